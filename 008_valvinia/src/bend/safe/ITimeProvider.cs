@@ -1,0 +1,9 @@
+using System;
+namespace valvinia.bend.safe {
+	/// <summary>
+	/// Lets callers get the current time through an interface, so tests can supply a fixed time.
+	/// </summary>
+	public interface ITimeProvider {
+		DateTime Now();
+	}
+}

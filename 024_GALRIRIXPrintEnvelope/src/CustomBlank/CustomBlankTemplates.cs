@@ -1,0 +1,6 @@
+using System.Windows.Forms;
+
+
+namespace GALRIRIX.PrintEnvelope.CustomBlank
+{	
+}

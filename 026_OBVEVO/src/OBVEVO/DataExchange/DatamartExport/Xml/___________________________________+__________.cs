@@ -1,0 +1,15 @@
+namespace OBVEVO.DataExchange.DatamartExport.Xml
+{
+    public class Имущество
+    {
+        public long Номер { get; set; }
+
+        public string Наименование { get; set; }
+
+        public Стоимость Стоимость { get; set; }
+
+        public string Третье_лицо { get; set; }
+
+        public string Доп_информация { get; set; }
+    }
+}

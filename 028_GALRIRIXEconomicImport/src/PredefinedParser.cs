@@ -1,0 +1,5 @@
+using OBVEVO.Common.CS;
+
+namespace GALRIRIX.Economic.Import
+{
+}

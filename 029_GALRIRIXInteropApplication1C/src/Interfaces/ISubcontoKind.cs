@@ -1,0 +1,13 @@
+namespace GALRIRIX.Interop.Application1C.Interfaces
+{
+	/// <summary>
+	/// Subconto kind.
+	/// </summary>
+	public interface ISubcontoKind
+	{
+		bool Selected();
+		int Number();
+		string SubcontoType();
+		string Identifier();
+	}
+}

@@ -1,0 +1,10 @@
+namespace GALRIRIX.Economic.Import
+{
+	public interface IGroupName
+	{
+		/// <summary>
+		/// GroupName can be both read and assigned.
+		/// </summary>
+		string GroupName {get; set;}
+	}
+}

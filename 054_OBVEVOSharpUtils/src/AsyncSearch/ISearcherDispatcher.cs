@@ -1,0 +1,6 @@
+namespace OBVEVO.SharpUtils.AsyncSearch;
+
+public interface ISearcherDispatcher : IRevisionedRequestDispatcher, IRevisionedRequest, IRequest, IDispatcher
+{
+    ISearcher Searcher { get; set; }
+}

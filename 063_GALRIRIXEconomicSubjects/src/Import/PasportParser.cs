@@ -1,0 +1,45 @@
+namespace GALRIRIX.Economic.Subjects.Import
+{
+    using System.Text.RegularExpressions;
+
+    /// <summary>
+    /// Представляет парсер сырых данных для корректного разделения информации о паспорте.
+    /// </summary>
+    public class PasportParser
+    {
+        /// <summary>
+        /// Серия паспорта.
+        /// </summary>
+        /// <param name="txt">Сырой текст.</param>
+        /// <returns>Возвращает серию паспорта.</returns>
+        public static Match Series(string txt)
+        {
+            // Matches the first four digits in a row, even when they begin a longer run.
+            return Regex.Match(txt, @"(\d{4})");
+        }
+
+        /// <summary>
+        /// Номер паспорта.
+        /// </summary>
+        /// <param name="txt">Сырой текст.</param>
+        /// <returns>Возвращает номер паспорта.</returns>
+        public static Match Number(string txt)
+        {
+            // Takes the first run of six digits anywhere in the text, so digits written together,
+            // as in "4510123456", give "451012". If nothing matches, Success is false.
+            return Regex.Match(txt, @"(\d{6})");
+        }
+
+        /// <summary>
+        /// Кем выдан.
+        /// </summary>
+        /// <param name="txt">Сырой текст.</param>
+        /// <returns>Возвращает "кем выдан" паспорта.</returns>
+        public static Match WhoIssued(string txt)
+        {
+            // Runs from "выдан" in any case to the end of that line, because . does not cross a
+            // newline.
+            return Regex.Match(txt, @"(выдан.*)", RegexOptions.IgnoreCase);
+        }
+    }
+}

@@ -1,0 +1,7 @@
+namespace OBVEVO.WebForms.Interfaces
+{
+    public interface IOptimizationLog
+    {
+        void OptWarn(string message);
+    }
+}

@@ -1,0 +1,60 @@
+namespace OBVEVO.CaseBook.CaseBook {
+    using System.Runtime.Serialization;
+    using System;
+    
+    
+    [System.Diagnostics.DebuggerStepThroughAttribute()]
+    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Runtime.Serialization", "4.0.0.0")]
+    [System.Runtime.Serialization.DataContractAttribute(Name="ActPersonDamagesBankruptMessage", Namespace="")]
+    [System.SerializableAttribute()]
+    public class ActPersonDamagesBankruptMessage : OBVEVO.CaseBook.CaseBook.BankruptMessage {
+
+        [System.Runtime.Serialization.OptionalFieldAttribute()]
+        private OBVEVO.CaseBook.CaseBook.PersonForResponsibility[] AnotherPersonsForResponsibilityField;
+
+        [System.Runtime.Serialization.OptionalFieldAttribute()]
+        private OBVEVO.CaseBook.CaseBook.BankruptSupervisoryPerson[] BankruptSupervisoryPersonsField;
+
+        [System.Runtime.Serialization.OptionalFieldAttribute()]
+        private System.Nullable<int> DeclarationPersonDamagesMessageIdField;
+        
+        [System.Runtime.Serialization.DataMemberAttribute()]
+        public OBVEVO.CaseBook.CaseBook.PersonForResponsibility[] AnotherPersonsForResponsibility {
+            get {
+                return this.AnotherPersonsForResponsibilityField;
+            }
+            set {
+                if ((object.ReferenceEquals(this.AnotherPersonsForResponsibilityField, value) != true)) {
+                    this.AnotherPersonsForResponsibilityField = value;
+                    this.RaisePropertyChanged("AnotherPersonsForResponsibility");
+                }
+            }
+        }
+        
+        [System.Runtime.Serialization.DataMemberAttribute()]
+        public OBVEVO.CaseBook.CaseBook.BankruptSupervisoryPerson[] BankruptSupervisoryPersons {
+            get {
+                return this.BankruptSupervisoryPersonsField;
+            }
+            set {
+                if ((object.ReferenceEquals(this.BankruptSupervisoryPersonsField, value) != true)) {
+                    this.BankruptSupervisoryPersonsField = value;
+                    this.RaisePropertyChanged("BankruptSupervisoryPersons");
+                }
+            }
+        }
+        
+        [System.Runtime.Serialization.DataMemberAttribute()]
+        public System.Nullable<int> DeclarationPersonDamagesMessageId {
+            get {
+                return this.DeclarationPersonDamagesMessageIdField;
+            }
+            set {
+                if ((this.DeclarationPersonDamagesMessageIdField.Equals(value) != true)) {
+                    this.DeclarationPersonDamagesMessageIdField = value;
+                    this.RaisePropertyChanged("DeclarationPersonDamagesMessageId");
+                }
+            }
+        }
+    }
+}

@@ -1,0 +1,21 @@
+using Interop.Elrolor.Model;
+using System;
+
+
+namespace D
+{
+    class EfrsbDemandWithMessages
+    {
+        public EfrsbDemandItem EfrsbDemand { get; set; } = new EfrsbDemandItem();
+        public B ElrolorMessages { get; set; } = new B();
+    }
+    class EfrsbDemandItem
+    {
+        public Guid Id { get; set; }
+        public Guid ManagerProcedureId { get; set; }
+        public Guid? ItemId { get; set; }
+        public MessageType MessageType { get; set; }
+        public DateTime DateNeedOccurrence { get; set; }
+        public DateTime DateEstimated { get; set; }
+    }
+}

@@ -1,0 +1,23 @@
+namespace GARTARO.Domain
+{
+    /// <summary>
+    /// Статус выполнения задачи.
+    /// </summary>
+    public enum TaskStatus
+    {
+        /// <summary>
+        /// Открыта.
+        /// </summary>
+        Opened,
+
+        /// <summary>
+        /// Выполнена.
+        /// </summary>
+        Done,
+
+        /// <summary>
+        /// Отменена.
+        /// </summary>
+        Ignored
+    }
+}

@@ -1,0 +1,43 @@
+namespace OBVEVO.Domain.BackgroundTasks
+{
+    /// <summary>
+    /// Тип текущего статуса фоновой задачи
+    /// </summary>
+    public enum TaskCurrentStatusType
+    {
+        /// <summary>
+        /// Неизвестный статус
+        /// </summary>
+        None,
+
+        /// <summary>
+        /// Выполняется
+        /// </summary>
+        Executing,
+
+        /// <summary>
+        /// Ожидание 
+        /// </summary>
+        Waiting,
+
+        /// <summary>
+        /// Пауза
+        /// </summary>
+        Pause,
+
+        /// <summary>
+        /// Завершено
+        /// </summary>
+        Completed,
+
+        /// <summary>
+        /// Ошибка
+        /// </summary>
+        Error,
+
+        /// <summary>
+        /// Отменена
+        /// </summary>
+        Canceled
+    }
+}

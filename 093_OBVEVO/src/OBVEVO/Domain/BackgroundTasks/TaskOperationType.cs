@@ -1,0 +1,23 @@
+namespace OBVEVO.Domain.BackgroundTasks
+{
+    /// <summary>
+    /// Тип операции фоновой задачи
+    /// </summary>
+    public enum TaskOperationType
+    {/// <summary>
+     /// Неизвестная операция
+     /// </summary>
+        None,
+
+        /// <summary>
+        /// Генерация отчета АУ
+        /// </summary>
+        GenerationReportAU,
+
+        /// <summary>
+        /// Values are implicit, so this is 2; putting a new member in front of it would change the
+        /// stored value.
+        /// </summary>
+        SendingReportToCreditorsViaEmail
+    }
+}

@@ -1,0 +1,25 @@
+using Newtonsoft.Json;
+using OBVEVO.Domain.Report.Receipt;
+using System;
+
+namespace OBVEVO.Domain.MassReport.PacketReport
+{
+    /// <summary>
+    /// Отчет пакетный
+    /// </summary>
+    public class PacketReport : Report
+    {
+        /// <summary>
+        /// Идентифкатор кредитора
+        /// </summary>
+        [JsonProperty("creditorId")]
+        public Guid CreditorId { get; set; }
+
+
+        /// <summary>
+        /// Кредитор
+        /// </summary>
+        [JsonProperty("creditorName")]
+        public String CreditorName { get; set; }
+    }
+}

@@ -1,0 +1,10 @@
+namespace OBVEVO.Domain.PacketRequest
+{
+
+    /// <summary>
+    /// ФИО должностного лица
+    /// </summary>
+    public class ControlPersonInfo
+    {
+    }
+}

@@ -1,0 +1,19 @@
+using System;
+
+namespace App.Core
+{
+    /// <summary>
+    /// Plain value pair. A default instance has an empty Guid and a null Label.
+    /// </summary>
+    public struct SessionKey
+    {
+        public Guid Identifier;
+        public string Label;
+
+        public SessionKey(Guid aa, string ab)
+        {
+            this.Identifier = aa;
+            this.Label = ab;
+        }
+    }
+}

@@ -1,0 +1,7 @@
+namespace App.Core2
+{
+	/// <summary>
+	/// Callback receiving a result.
+	/// </summary>
+	public delegate void EntryHandler(ResultArgs p0);
+}

@@ -1,0 +1,7 @@
+namespace App.Core2
+{
+	public interface IActionable
+	{
+		void Execute();
+	}
+}

@@ -1,0 +1,7 @@
+namespace App.Core2
+{
+	public interface IItemVisitor
+	{
+		void Accept(INode p0);
+	}
+}

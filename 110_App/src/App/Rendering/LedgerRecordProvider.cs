@@ -1,0 +1,25 @@
+using App.Commit;
+using App.Core2;
+using System;
+using System.Data;
+using System.Runtime.InteropServices;
+
+namespace App.Rendering
+{
+	/// <summary>
+	/// Session whose save goes through LedgerRecordHandler into the schedules table.
+	/// </summary>
+	[ComVisible(true)]
+	public class LedgerRecordProvider : RecordSession
+	{
+		public LedgerRecordProvider(IDbConnection connection, Guid ownerId)
+			: base(connection, ownerId)
+		{
+		}
+
+		protected override INode CreateCommand(IDbConnection connection)
+		{
+			return new LedgerRecordHandler(this, connection);
+		}
+	}
+}

@@ -1,0 +1,9 @@
+using System;
+
+namespace App.Storage
+{
+	public interface IObjectSource : ICloneable
+	{
+		object GetObject();
+	}
+}

@@ -1,0 +1,10 @@
+using System.Runtime.InteropServices;
+
+namespace App.Storage
+{
+	[ComVisible(true)]
+	public interface IStartable
+	{
+		void Start();
+	}
+}

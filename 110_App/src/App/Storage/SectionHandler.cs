@@ -1,0 +1,4 @@
+namespace App.Storage
+{
+	public delegate void SectionHandler(object p0, ChangeEventArgs p1);
+}

@@ -1,0 +1,9 @@
+using System.Runtime.InteropServices;
+
+namespace AppointmentSync
+{
+	[ComVisible(true)]
+	public class LegacyPlaceholder
+	{
+	}
+}

@@ -1,0 +1,18 @@
+using System.CodeDom.Compiler;
+using System.ComponentModel;
+using System.Diagnostics;
+using Microsoft.VisualBasic.Devices;
+
+namespace AppointmentSync
+{
+	[GeneratedCode("MyTemplate", "11.0.0.0")]
+	[EditorBrowsable(EditorBrowsableState.Never)]
+	internal class MyComputer : Computer
+	{
+		[DebuggerHidden]
+		[EditorBrowsable(EditorBrowsableState.Never)]
+		public MyComputer()
+		{
+		}
+	}
+}

@@ -1,0 +1,24 @@
+using System;
+
+namespace GARTARO.Domain
+{
+    /// <summary>
+    /// Manager identity together with login data for an external service.
+    /// </summary>
+    public class ManagerInfo
+    {
+        public Guid Id { get; set; }
+
+        public string FirstName { get; set; }
+
+        public string LastName { get; set; }
+
+        public string MiddleName { get; set; }
+
+        public string ElrolorRegNum { get; set; }
+
+        public string RsitLogin { get; set; }
+        
+        public string RsitPassword { get; set; }
+    }
+}

@@ -1,0 +1,31 @@
+using App.Resources;
+
+using System.Runtime.InteropServices;
+
+namespace Integration.Providers {
+	[ComVisible(true)]
+	public class ListProvider : global::Reports.ProviderBase {
+		public ListProvider() {
+		}
+		public override string Key {
+			get {
+				return StringTable.bPT();
+			}
+		}
+		/// <summary>
+		/// Uses two sources in Clean mode. ProviderHost.Open overwrites the IsHidden set here from
+		/// the key.
+		/// </summary>
+		public override global::Dialogs2.ColumnSpec Build(string key) {
+			base.Build(key);
+			return new global::Dialogs2.ColumnSpec(StringTable.dvv(), new global::Dialogs2.ListSource[]
+			{
+				global::Dialogs2.SourceCatalog.Source27,
+				global::Dialogs2.SourceRegistry.DefaultSource
+			}, global::Dialogs2.RecordState.Clean)
+			{
+				IsHidden = true
+			};
+		}
+	}
+}

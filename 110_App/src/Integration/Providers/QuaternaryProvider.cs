@@ -1,0 +1,32 @@
+using App.Resources;
+
+using System.Runtime.InteropServices;
+
+namespace Integration.Providers {
+	[ComVisible(true)]
+	public class QuaternaryProvider : global::Reports.ProviderBase {
+		public QuaternaryProvider() {
+		}
+		public override string Key {
+			get {
+				return StringTable.dvx();
+			}
+		}
+		/// <summary>
+		/// Fixed value, whatever key was passed to Build. Dirty mode makes ProviderHost open a
+		/// SearchDialog.
+		/// </summary>
+		public override string ShortKey {
+			get {
+				return StringTable.aFK();
+			}
+		}
+		public override global::Dialogs2.ColumnSpec Build(string key) {
+			base.Build(key);
+			return new global::Dialogs2.ColumnSpec(StringTable.dvw(), new global::Dialogs2.ListSource[]
+			{
+				global::Dialogs2.SourceCatalog.Source23
+			}, global::Dialogs2.RecordState.Dirty);
+		}
+	}
+}

@@ -1,0 +1,53 @@
+namespace OBVEVO.Domain.Logs
+{
+    public enum SectionType
+    {
+        /// <summary>
+        /// None has no LogInfo label. The labelled sections number implicitly from Mails 1 to
+        /// BankCards 13.
+        /// </summary>
+        None = 0,
+
+        /// <summary>
+        /// Values follow declaration order, so inserting a member shifts every later number.
+        /// </summary>
+        [LogInfo("Делопроизводство")]
+        Mails,
+
+        [LogInfo("Доходы/Расходы")]
+        AccountTransactions,
+
+        [LogInfo("Реестр кредиторов")]
+        CreditorClaims,
+
+        [LogInfo("Текущие требования")]
+        CurrentCreditorClaims,
+
+        [LogInfo("Реестр жилых помещений")]
+        BuilderCreditorClaims,
+
+        [LogInfo("Контрагенты")]
+        Contacts,
+
+        [LogInfo("Планирование")]
+        Planning,
+
+        [LogInfo("Конкурсная масса")]
+        BankruptcyEstate,
+
+        [LogInfo("Документы")]
+        Documents,
+
+        [LogInfo("Пакетная генерация запросов")]
+        PacketRequest,
+
+        [LogInfo("Процедуры")]
+        Procedures,
+
+        [LogInfo("Банковские счета")]
+        BankAccounts,
+
+        [LogInfo("Банковские карты")]
+        BankCards,
+    }
+}

@@ -1,0 +1,12 @@
+namespace OBVEVO.Domain.ManagerProcedure
+{
+	public enum ProcedureFinishStatus
+	{
+		/// <summary>
+		/// Active is 0, so an unset status reads as active.
+		/// </summary>
+		Active = 0,
+		Completed,
+		ProductionFinished,
+	}
+}

@@ -1,0 +1,45 @@
+namespace OBVEVO.Domain.PacketRequest
+{
+	/// <summary>
+	/// Every value is explicit and they run 0 to 35 without gaps. The next free number is 36.
+	/// </summary>
+	public enum RequestTypeEnum
+	{
+		Other = 0,
+		Account = 1,
+		Transport = 2,
+		BankRequest = 3,
+		RealEstate = 4,
+		SocialInsurance = 5,
+		PensionFund = 6,
+		Bailiffs = 7,
+		GIMS = 8,
+		Gostekhnadzor = 9,
+		Rosimushchestvo = 10,
+		Director = 11,
+		NotificationInFederalRegistrationService = 12,
+		Debtor = 13,
+		EGRN = 14,
+		RegistryOffice = 15,
+		BTI = 16,
+		Rospatent = 17,
+		Pawnshop = 18,
+		EmploymentService = 19,
+		Administration = 20,
+		Employer = 21,
+		Rostechnadzor = 22,
+		Aviation = 23,
+		BKI = 24,
+		NSIS = 25,
+		Regardie = 26,
+		UVM = 27,
+		EGRUL = 28,
+		Depositary = 29,
+		SecuritiesRegistrar = 30,
+		CKKI = 31,
+		PetitionToCourt = 32,
+		SFR = 33,
+		RequestBeIncludedInRCC = 34,
+		EGRN_FULL = 35
+	}
+}

@@ -1,0 +1,7 @@
+namespace Interop.Arbitr
+{
+	public sealed class ActionRuleParam : NamedParam
+	{
+        public bool IsSingleParam;
+	}
+}

@@ -1,0 +1,9 @@
+namespace SELRERA.DB
+{
+    public enum DbTypes
+    {
+        Unknown,
+        MsAccess,
+        PostgreSql
+    }
+}

@@ -1,0 +1,10 @@
+namespace GARTARO.ReportPreviewPersonal.Report.Models
+{
+    /// <summary>
+    /// Empty section class; this procedure adds no fields of its own.
+    /// </summary>
+    public class ПроцедураВУ
+    {
+        
+    }
+}

@@ -1,0 +1,16 @@
+using GARTARO.Robot.Денежные_срества;
+
+namespace GARTARO.Robot
+{
+    public class Расчет : IРасчёты
+    {
+        /// <summary>
+        /// Returns only the group's opening balance; the cases and procedure id are not consulted.
+        /// </summary>
+        public decimal ТекущееСальдо(IДела дела, string manproc_id, Учётная_группа учетнаяГруппа)
+        {
+            decimal текущее_сальдо = учетнаяГруппа.Начальное_сальдо;
+            return текущее_сальдо;
+        }
+    }
+}

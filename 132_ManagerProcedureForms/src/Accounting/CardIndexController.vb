@@ -1,0 +1,21 @@
+Imports OBVEVO
+
+Namespace Accounting
+Public Class CardIndexController : Inherits ManagerProcedureForms.AnalyticsController
+    ' Основной контролер
+    Shared Property AnalyticsCardIndexControllerInstance As CardIndexController = Nothing
+
+    Public Sub New(ByVal assport As UIBase.IView)
+        MyBase.New(assport)
+        ' The shared property holds the most recently constructed instance.
+        AnalyticsCardIndexControllerInstance = Me
+    End Sub
+
+    Public Overrides ReadOnly Property RightToolbarActions As UIBase.Action()
+        Get
+            ' This section has no right-hand toolbar actions.
+            Return Nothing
+        End Get
+    End Property
+End Class
+End Namespace

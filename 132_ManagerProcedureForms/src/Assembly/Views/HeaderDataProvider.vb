@@ -1,0 +1,108 @@
+Imports OBVEVO.Common
+Imports OBVEVO.Data
+Imports OBVEVO.Data.BO
+Imports OBVEVO.Reports
+
+Namespace Assembly.Views
+    ''' <summary>
+    ''' Builds header data for procedure reports and maps header ids to known report document kinds.
+    ''' </summary>
+    Public Class HeaderDataProvider
+
+        Public Shared Function BuildManagerReport(managerProcedure As ManagerProcedureDS.ManagerProcedureRow, debtor As DeptorDS.DeptorRow, manager As ManagerDS.ManagerRow, procedure As ProcedureDS.ProcedureRow) As HeaderBO.GetManagerData
+            Dim managerData As New HeaderBO.GetManagerData
+            ' For procedures against individuals, the name comes from GetPhysicalDebtorFioRod.
+            ' Otherwise the name column is used as is.
+            If DBCommon.ProcedureForPhysical(managerProcedure.procedure_id) Then
+                managerData.DeptorName = BaseGenerator.GetPhysicalDebtorFioRod(debtor)
+            Else
+                managerData.DeptorName = debtor.name
+            End If
+
+            managerData.DefaultPostAddress = manager.default_post_address
+            managerData.ManagerName = FormatManagerName(manager)
+            ' The combined address column wins. The split fields are used only when it is null or
+            ' empty.
+            managerData.ManagerAdress = If(manager.Isc_addressNull(), String.Empty, manager.c_address)
+            If String.IsNullOrEmpty(managerData.ManagerAdress) Then managerData.ManagerAdress = StringUtils.Address(manager.a_index, manager.a_region, manager.a_city, manager.a_address, StringUtils.AddressForm.OneString)
+            ' A missing phone prints as a dash, and a missing email as empty text.
+            managerData.ManagerPhone = If(manager.IsphoneNull(), "-", manager.phone)
+            managerData.ManagerEmail = If(manager.IsemailNull(), String.Empty, manager.email)
+            managerData.ManagerMemberOf = manager.memberof
+            managerData.DeptorFax = manager.fax
+            managerData.DeptorFullName = debtor.fullname
+            managerData.DeptorINN = debtor.inn
+            managerData.DeptorKPP = debtor.kpp
+            managerData.DeptorAdress = StringUtils.Address(debtor.post_index, debtor.region1, debtor.city, debtor.a_address, StringUtils.AddressForm.OneString)
+            ' The whole title is upper-cased for headings.
+            managerData.ProcedureTitle = procedure.managertitle.ToString().ToUpper()
+            ' Only the first letter is upper-cased: "temporary manager" becomes "Temporary
+            ' manager". managertitle must not be empty, or indexing character 0 throws.
+            managerData.ProcedureManagerTitle = procedure.managertitle(0).ToString().ToUpper() + procedure.managertitle.Substring(1)
+            managerData.ManagerProcedure = managerProcedure
+            Return managerData
+
+        End Function
+
+        Public Shared Function GetHeaderDocumentId(headerId As Guid) As DBCommon.HeaderDocumentId
+            ' Guid.Empty and any id not listed below map to UnasignedManagerReports.
+            If headerId = Guid.Empty Then Return DBCommon.HeaderDocumentId.UnasignedManagerReports
+            Select Case headerId
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.PatrimonyAudit)
+                    Return DBCommon.HeaderDocumentId.PatrimonyAudit
+
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.ReportManagerActivity)
+                    Return DBCommon.HeaderDocumentId.ReportManagerActivity
+
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.InventoryOfProperty)
+                    Return DBCommon.HeaderDocumentId.InventoryOfProperty
+
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.ConversionPeriodReport)
+                    Return DBCommon.HeaderDocumentId.ConversionPeriodReport
+
+
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.LiquidationPeriodIncomingBalanceMonetary)
+                    Return DBCommon.HeaderDocumentId.LiquidationPeriodIncomingBalanceMonetary
+
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.ArbitrationCourtOrder)
+                    Return DBCommon.HeaderDocumentId.ArbitrationCourtOrder
+
+
+                Case Else
+                    Return DBCommon.HeaderDocumentId.UnasignedManagerReports
+            End Select
+
+        End Function
+
+        Public Shared Function GetFirstDocumentId(headerId As Guid) As Guid
+            Dim headerData As HeaderDS = HeaderBO.GetByID(headerId)
+            ' Only the first header row is used. When there is no row, the result is Guid.Empty.
+            Dim HeaderRow As HeaderDS.HeaderRow = headerData.Header.FirstOrDefault
+            If HeaderRow IsNot Nothing Then
+                Return HeaderRow.document_id
+            End If
+            Return Guid.Empty
+        End Function
+
+        Public Shared Function IsSpecialHeaderDocument(headerId As Guid) As Boolean
+            ' True when the header's first document is the arbitration court order.
+            Return (GetFirstDocumentId(headerId) = DBCommon.GetGuid(DBCommon.HeaderDocumentId.ArbitrationCourtOrder))
+        End Function
+
+        ''' <summary>
+        ''' Gives last name and first name, plus the middle name only when present, separated by
+        ''' single spaces. For example, "A B" when there is no middle name.
+        ''' </summary>
+        Private Shared Function FormatManagerName(managerRow As ManagerDS.ManagerRow) As String
+
+            Dim fio As String = String.Empty
+            With managerRow
+                fio &= .lastname & " " & .firstname
+                If Not .IsmiddlenameNull Then fio &= " " & .middlename
+            End With
+            Return fio
+
+        End Function
+
+    End Class
+End Namespace

@@ -1,0 +1,6 @@
+Namespace ManagerProcedureForms
+    Partial Public Class AssemblyController
+        Inherits ControllerBase
+
+    End Class
+End Namespace

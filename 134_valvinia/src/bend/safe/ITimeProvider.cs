@@ -1,0 +1,10 @@
+using System;
+
+namespace valvinia.bend.safe {
+	/// <summary>
+	/// Lets callers substitute the current time, for example in tests.
+	/// </summary>
+	public interface ITimeProvider {
+		DateTime Now();
+	}
+}

@@ -1,0 +1,6 @@
+Namespace App.Interop
+Partial Class CardIndexPage
+    Inherits CreditorClaims.ExtBrowserControl
+
+End Class
+End Namespace

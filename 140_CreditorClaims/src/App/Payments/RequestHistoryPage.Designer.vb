@@ -1,0 +1,6 @@
+Namespace App.Payments
+Partial Class RequestHistoryPage
+    Inherits CreditorClaims.ExtBrowserControl
+
+End Class
+End Namespace

@@ -1,0 +1,377 @@
+Imports Newtonsoft.Json
+Imports Interop.Datamart
+Imports OBVEVO.UIBase
+Imports OBVEVO.Data
+Imports OBVEVO.Data.BO
+Imports OBVEVO.UIBase.Lookup
+Imports OBVEVO.Common
+Imports OBVEVO.Domain.CreditorMeetings
+Imports OBVEVO.Domain.CreditorMeetings.Initiator
+Imports OBVEVO.SharpUtils.Actions
+Imports OBVEVO.WebForms
+Imports OBVEVO.Model.Assembly
+Imports GARTARO.CreditorMeetings.Core
+Imports GARTARO.CreditorMeetings.Core.Interfaces
+Imports GARTARO.Data.CS
+Imports GARTARO.Data.CS.CreditorMeeting
+
+Namespace CreditorClaims
+Partial Public Class AssemblyController
+    Inherits GridViewBase
+
+    Public Class SectionActions
+        Public Shared Creditors As New Action("AssemblyCreditorSection", "Собрание кредиторов", "claim-list.png", ActionTypes.Product)
+        Public Shared CommitteeCreditors As New Action("AssemblyCommitteeCreditorSection", "Комитет кредиторов", "claim-list.png", ActionTypes.Product)
+        Public Shared Workers As New Action("AssemblyWorkerSection", "Собрание работников", "claim-list.png", ActionTypes.Product)
+
+        Public Shared Developers As New Action("AssemblyDevelopers", "Собрание дольщиков", "claim-list.png", ActionTypes.Product)
+
+        Public Shared ElectronicMeeting As New Action("«Перейти в раздел электронных собраний кредиторов»", "Электронное собрание", "claim-list.png", ActionTypes.Product)
+    End Class
+
+    Public Function GetDefaultAddresses(memberGroup As String, extended As Boolean) As String
+        Logger.WarnFormat("AssemblyController начали выполнение GetDefaultAddressesForAssembly")
+        ' Addresses are scoped by manager, debtor, procedure and the controller's meeting type, so
+        ' the same member group can give different lists per meeting type.
+        Dim result As String = JsonDBFactory.GetDefaultAddressesForAssembly(WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ManProcId, Me.AssemblyType, memberGroup, extended)
+        Logger.WarnFormat("AssemblyController закончили выполнение GetDefaultAddressesForAssembly")
+        Return result
+    End Function
+
+    Public Sub PrintBulletins(membersJson As String, printDirectly As Boolean)
+        ' Direct printing skips the template dialog and the date switch, and opens the bulletin
+        ' page with an empty member list instead of membersJson.
+        If printDirectly Then
+            OpenWebDocumentBrowser("000000d1-0000-0000-0000-000000000000", String.Empty)
+        Else
+            Try
+                Dim assemblySource As AssemblyAdapter = CurrentState.AssemblySourceCache
+                ' The procedure's current meeting date is switched to this meeting's date only
+                ' while the modal bulletin dialog below is open. The matching check after
+                ' ShowDialog puts the earlier date back, so the stored date is unchanged once
+                ' printing ends.
+                Dim oldDate As DateTime = GetLatestAssemblyDate()
+                If (oldDate <> assemblySource.AssemblyDate) Then
+                    ManagerProcedureBO.SetCurrentAssemblyDate(WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, assemblySource.AssemblyDate, False)
+                End If
+
+                ' 000000d1-0000-0000-0000-000000000000 -- Бюллетень для голосования, в печатной форме собрания кредиторов.
+                Dim bulletinTemplateId As Guid = Util.ConvertLongToGuid(209L)
+                ' The callback reopens the same bulletin page with the members passed in by the
+                ' web page. The dialog is owned by the view form.
+                Dim formDocument As New ActionDocumentForm(AMAState.ManProcId, New Guid(GetActionId(bulletinTemplateId.ToString())), bulletinTemplateId, DirectCast(View, Form), True, _
+                                                       Nothing, Sub(doc) OpenWebDocumentBrowser("000000d1-0000-0000-0000-000000000000", membersJson), "")
+                formDocument.ShowDialog(DirectCast(View, Form))
+
+                ' This restores the date saved before the dialog. It runs only when the two dates
+                ' differed, which is the same condition that triggered the switch.
+                If (oldDate <> assemblySource.AssemblyDate) Then
+                    ManagerProcedureBO.SetCurrentAssemblyDate(WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, oldDate, False)
+                End If
+
+            Catch ex As Exception
+                Alert.Error("Ошибка при печати пакета бюллетеней", ex)
+            End Try
+        End If
+    End Sub
+
+    Public Function GetBuildersObjects() As String
+        Logger.WarnFormat("AssemblyController начали выполнение GetListBuildersObjects")
+        Dim result As String = JsonDBFactory.GetBuildersObject(AMAState.ManProcId)
+        Logger.WarnFormat("AssemblyController закончили выполнение GetListBuildersObjects")
+        Return result
+    End Function
+
+    Public Function GetBuilderCreditorsCount(objectId As Guid, dateJson As String) As String
+        Logger.WarnFormat("AssemblyController начали выполнение GetCountBuildersCreditors")
+        ' dateJson must be a JSON date literal, quotes included, in the format set by
+        ' JsonDateSettings. A bare date string fails to deserialize.
+        Dim data As DateTime = JsonConvert.DeserializeObject(Of DateTime)(dateJson, JsonDBFactory.JsonDateSettings)
+        Dim result As String = JsonDBFactory.GetCountBuildersCreditors(AMAState.ManProcId, objectId, data)
+        Return result
+    End Function
+
+    Public Function GetProceduresAgenda() As String
+        Logger.WarnFormat("AssemblyController - начали выполнение GetProceduresAgenda")
+        ' The agenda list depends on the meeting type as well as the manager and procedure.
+        Dim result As String = JsonDBFactory.GetProceduresAgenda(WorkspaceState.CurrentManagerId, Me.AssemblyType, AMAState.ManProcId)
+        Return result
+    End Function
+
+    Public Function GetProcedureAgendaFull() As String
+        Logger.WarnFormat("AssemblyController - Начали выполнение GetProcedureAgendaFull")
+        Dim result As String = JsonDBFactory.GetProcedureAgendaFull(AMAState.ManProcId)
+        Return result
+    End Function
+
+    Private Function GetMemberIdsByStatus(json As String, memberType As String) As List(Of Guid)
+        Logger.WarnFormat("AssemblyController - начали выполнение GetArrayByMemberStatus")
+        ' The JSON must be an array of objects, each with "статус" and "Идентификатор" keys. A
+        ' missing key or an identifier that is not a GUID throws. Members whose status is unknown
+        ' map to an empty string, so an empty memberType selects exactly those members.
+        Return (From x In DirectCast(New Web.Script.Serialization.JavaScriptSerializer().DeserializeObject(json), IEnumerable)
+                Let member = CType(x, IDictionary(Of String, Object))
+                Where GetMemberTypeByStatus(member("статус")) = memberType
+                Select New Guid(member("Идентификатор").ToString())).ToList()
+    End Function
+
+
+    Public Function GetJudgeInfo() As String
+        Logger.WarnFormat("AssemblyController начали выполнение GetJudgeInfo")
+        Return JsonDBFactory.GetJudgeInfo(AMAState.ManProcId)
+    End Function
+
+    Private Function GetMemberTypeByStatus(status As String) As String
+        Logger.WarnFormat("AssemblyController - начали выполнение GetMemberTypeByStatus")
+        Dim result As String
+
+        ' Matching is exact and case-sensitive. The owner-representative status contains an en
+        ' dash, so a plain hyphen from the page falls through to Case Else.
+        Select Case status
+            Case "Конкурсный кредитор", "Уполномоченный орган", "Участник строительства"
+                Logger.WarnFormat("AssemblyController закончили выполнение GetMemberTypeByStatus")
+                result = "кредитор"
+            Case "СРО"
+                Logger.WarnFormat("AssemblyController закончили выполнение GetMemberTypeByStatus")
+                ' For "СРО" the status itself is the type, so callers compare against "СРО"
+                ' unchanged.
+                result = status
+            Case "Представитель собственника имущества должника – унитарного предприятия", "Представитель учредителей (участников) должника", "Представитель работников должника", "Представитель собрания кредиторов"
+                Logger.WarnFormat("AssemblyController закончили выполнение GetMemberTypeByStatus")
+                result = "представитель"
+            Case "Орган по контролю (надзору)", "Иной"
+                Logger.WarnFormat("AssemblyController закончили выполнение GetMemberTypeByStatus")
+                result = "иной"
+            Case Else
+                Logger.WarnFormat("AssemblyController закончили выполнение GetMemberTypeByStatus")
+                result = String.Empty
+        End Select
+
+        Return result
+    End Function
+
+    Public Sub ShowWebDocuments()
+        Dim assemblySource As AssemblyAdapter = CurrentState.AssemblySourceCache
+        Dim templateId As String = "0000dddd-0000-dddd-0000-dddd0000dddd"
+        ' The browser gets the cached meeting JSON together with the Word conversion, printing and
+        ' opening handlers.
+        Dim browser As New WebDocumentsBrowser(templateId, AMAState.ManProcId, assemblySource.Json, AddressOf HtmlToWord, AddressOf PrintHtmlWordDocument, AddressOf OpenWordDocument)
+        browser.ShowDialog(DirectCast(View, Form))
+    End Sub
+
+    Public Function GetDefaultReceptionTimeJson() As String
+        Logger.WarnFormat("AssemblyController начали выполнение GetDefaultReceptionTimeJson")
+        Return JsonDBFactory.GetDefaultReceptionTimeJson(WorkspaceState.CurrentManagerId)
+    End Function
+
+    Public Sub SetDefaultReceptionTime(value As String, id As String)
+        Logger.WarnFormat("AssemblyController начали выполнение SetDefaultReceptionTime")
+        JsonDBFactory.SetDefaultReceptionTime(WorkspaceState.CurrentManagerId, value, id)
+    End Sub
+
+    Public Function GetRosreestr() As String
+        Logger.WarnFormat("AssemblyController начали выполнение GetRosreestr")
+        Return JsonDBFactory.GetRosreestr(AMAState.DebtorID, AMAState.ManProcId)
+    End Function
+
+    Public Sub SaveRosreestr(json As String)
+        Logger.WarnFormat("AssemblyController начали выполнение SaveRosreestr")
+        JsonDBFactory.SaveRosreestr(AMAState.ManProcId, json)
+    End Sub
+
+    Public Function GetCountWorker() As String
+        Logger.WarnFormat("AssemblyController начали выполнение GetCountWorker")
+        Return JsonDBFactory.GetCountWorker(AMAState.DebtorID, AMAState.ManProcId)
+    End Function
+
+    Public Sub ShowProcedureDialog()
+        Dim workerForm As New Dismissal.WorkerListForm(AMAState.DebtorID, AMAState.ManProcId)
+        workerForm.ShowDialog()
+    End Sub
+
+    Public Function GetHolidaysByDate(year As Integer, month As Integer) As String
+        Logger.WarnFormat("AssemblyController начали выполнение GetHolidaysByDate")
+        Dim wcm As New WorkCalendarManager(Settings.Instance.AConnectedFMRoot)
+        Dim indexYear = wcm.GetCalendarIndexByYear(year)
+        ' A year missing from the work calendar yields an empty JSON array rather than an error.
+        If indexYear = -1 Then
+            Return "[]"
+        End If
+
+        Logger.WarnFormat("AssemblyController закончили выполнение GetHolidaysByDate")
+        ' The month is passed through unchanged, so it must use the numbering GetHolidaysInMonth
+        ' expects.
+        Return JsonConvert.SerializeObject(wcm.Years(indexYear).GetHolidaysInMonth(month))
+    End Function
+
+    Public Sub SendReportStatistic()
+        ' If the base controller does not implement IAmaController, no statistic is sent and no
+        ' error is raised.
+        Dim baseController = TryCast(AMABaseController.Instance, IAmaController)
+        If (baseController IsNot Nothing) Then
+            baseController.DoSendStatisticToDatamart(DMStatisticSections.DMGetContactStatuses, Nothing)
+        End If
+    End Sub
+
+    Public Sub SendSecondStatistic()
+        Dim baseController = TryCast(AMABaseController.Instance, IAmaController)
+        If (baseController IsNot Nothing) Then
+            baseController.DoSendStatisticToDatamart(DMStatisticSections.DMGetAddressesForMap, Nothing)
+        End If
+    End Sub
+
+    Public Sub SendThirdStatistic()
+        Dim baseController = TryCast(AMABaseController.Instance, IAmaController)
+        If (baseController IsNot Nothing) Then
+            baseController.DoSendStatisticToDatamart(DMStatisticSections.DMReceiveMail, Nothing)
+        End If
+    End Sub
+
+    Public Sub SendAssemblyStatistics(isNew As Boolean)
+        ' Unlike the three senders above, this one does not check the cast. DirectCast throws
+        ' InvalidCastException if the instance does not implement IAmaController.
+        Dim baseController = DirectCast(AMABaseController.Instance, IAmaController)
+        If (isNew) Then
+            baseController.DoSendStatisticToDatamart(DMStatisticSections.DMCreateNewAssembly, Nothing)
+        Else
+            baseController.DoSendStatisticToDatamart(DMStatisticSections.DMOpenAssembly, Nothing)
+        End If
+        ' This statistic is sent in addition to the create or open statistic, not instead of it.
+        If (Me.AssemblyType = BO.AssemblyType.AutomateGatheringDocument) Then
+            baseController.DoSendStatisticToDatamart(DMStatisticSections.DMAutomationAssembly, Nothing)
+        End If
+
+        If (Me.AssemblyType = BO.AssemblyType.ОтчетПоПроцедуре) Then
+            Dim procedureDS As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
+
+            ' If the procedure has no row, the report statistic is skipped without error.
+            If (procedureDS.ManagerProcedure.Count > 0) Then
+                Dim row = procedureDS.ManagerProcedure(0)
+                Dim ids As Guid() = {
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИсполнениеПолномочийЛиквидатора),
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИсполнениеПолномочийВЦелахПроведенияНаблюденияВДелеОБанкротстве),
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИсполнениеПолномочийПоВедениюПроцедурыРеструктуризацииДолгов),
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИсполнениеПолномочийПоРеализацииИмущества)}
+                ' The liquidation-report statistic is counted only for these four procedure types.
+                If ids.Contains(row.procedure_id) Then
+                    baseController.DoSendStatisticToDatamart(DMStatisticSections.DMOutputCreateEndLiquidation, Nothing)
+                End If
+            End If
+        End If
+    End Sub
+
+
+    Public Sub OpenInBrowser(url As String)
+        ' This always starts Internet Explorer, whatever the default browser is. Process.Start
+        ' throws if the executable cannot be found.
+        System.Diagnostics.Process.Start("iexplore.exe", url)
+    End Sub
+
+    Public Function GetRepresentatives(creditorContactIdText As String) As String
+        Try
+            ' A malformed identifier, like any other failure here, is logged and ends in "[]". The
+            ' page always gets an array back.
+            Dim creditorContactId = Guid.Parse(creditorContactIdText)
+            Dim listRepresentative =
+                    DirectCast(New CreditorRepresentativeController(DB.g_Connection), ICreditorRepresentativeController).GetByDebtorIdByCreditorContactId(AMAState.DebtorID, creditorContactId)
+            Dim result As String = JsonConvert.SerializeObject(listRepresentative)
+            Return result
+        Catch ex As Exception
+            TypeLogger.ErrorFormat("Ошибка получении списка представителей: {0}", ex)
+        End Try
+        Return "[]"
+    End Function
+
+    Public Function CreateRepresentative2(json As String) As String
+        ' The statistic is sent before the JSON is parsed, so it is recorded even when creation
+        ' fails.
+        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.DMGetListRepresentative, Nothing)
+        Dim CreditorRepControler As New CreditorRepresentativeController(DB.g_Connection)
+        Dim creditorRepresentativeRegister As CreditorRepresentativeRegister = JsonConvert.DeserializeObject(Of CreditorRepresentativeRegister)(json)
+        Dim new_record_id = DirectCast(CreditorRepControler, ICreditorRepresentativeController).CreateRepresentative(creditorRepresentativeRegister, AMAState.DebtorID, AMAState.ManProcId)
+        ' The page receives the new record identifier as a JSON value, not as a bare string.
+        Dim resultJson As String = JsonConvert.SerializeObject(new_record_id)
+        Return resultJson
+    End Function
+
+
+    Public Function DeleteRepresentative(representativeId As Guid) As Boolean
+        Dim CreditorRepControler As New CreditorRepresentativeController(DB.g_Connection)
+        Dim result As Boolean = DirectCast(CreditorRepControler, ICreditorRepresentativeController).DeleteRepresentativeById(representativeId)
+        Return result
+    End Function
+
+    Public Function SelectCreditors() As String
+        Dim result As String
+
+        Dim headSettings As New LookupSettings("Выбор кредитора", {LFilters.Creditors}, TypeLookup.Standart)
+        Dim lookupForm As New StandartLookup.FormLookup(headSettings)
+        Dim dr As DialogResult = lookupForm.ShowDialog()
+        If dr = DialogResult.OK Then
+            Dim cont_row = lookupForm.MyState.SelectRows(True).Cast(Of ContactDS.ContactRow)()
+            ' Every chosen contact becomes an initiator of type ArbitrationManager, and its full
+            ' address is stored in ShortName.
+            result = JsonConvert.SerializeObject(cont_row.[Select](Function(x) New OBVEVO.Domain.CreditorMeetings.Initiator.MeetingInitiator With {.Id = x.contact_id, .InitiatorType = InitiatorType.ArbitrationManager, .Name = x.name, .ShortName = x.full_address}).ToArray())
+        Else
+            ' On cancel this returns an empty string rather than "[]". The page must treat an
+            ' empty string as "nothing chosen".
+            result = ""
+        End If
+        Return result
+    End Function
+
+    Public Sub CheckRosreestrNotFilled()
+        If AssemblyType = BO.AssemblyType.Creditors OrElse AssemblyType = BO.AssemblyType.MemberCreditors Then
+            ' The warning appears only for creditor and member-creditor meetings. It is skipped
+            ' once the user has ticked "don't show again".
+            If Not Settings.Instance.DoNotShowNotFoundRosreestrForNewMeeting AndAlso ManagerProcedureBO.GetByManProcId(AMAState.ManProcId).ManagerProcedure.FirstOrDefault().Isrosreestr_idNull Then
+                Dim infoIcon As Icon = WinAPIWrapper.GetSystemIcon(MessageBoxIcon.Information)
+                Dim res As CustomMessageBox.CustomButtonResult
+                Using msg = New CustomMessageBox.FormMessageCustomButtons( _
+                   "В свойствах процедуры, на вкладке ""Дополнительно"", не заполнено поле" & vbNewLine &
+                   """Росреестр""." & vbNewLine &
+                   "В созданом собрании, Росреестр не попадет в список лиц, которым" & vbNewLine &
+                   "будет направлено уведомление о собрании кредиторов." & vbNewLine &
+                   "Если хотите, чтобы Росреестру было направлено уведомление о " & vbNewLine &
+                   "собрании кредиторов, заполните поле ""Росреестр"" в свойствах" & vbNewLine &
+                   "процедуры, на вкладке ""Дополнительно"".", Application.ProductName, _
+                   "Заполнить наименование Росреестра", "ОК", "", infoIcon, 450, True)
+                    msg.ShowDialog()
+                    res = msg.CustomButtonResult
+                    ' The checkbox state is saved whichever button was pressed.
+                    Settings.Instance.DoNotShowNotFoundRosreestrForNewMeeting = msg.DontShowAgain
+                End Using
+                ' Button1 is the "fill in Rosreestr" button. It opens the procedure properties
+                ' directly on the additional tab.
+                If res = CustomMessageBox.CustomButtonResult.Button1 Then
+                    Using frm As New ManagerProcedureForm(AMAState.ManProcId, "AdditionalTab", Nothing)
+                        frm.ShowDialog(AMAState.MainForm)
+                    End Using
+                End If
+            End If
+        End If
+    End Sub
+
+    Public Function GetShowInManagerReport(assemblyId As Guid) As Boolean
+        ' An empty id means the meeting is not saved yet. The flag then reads as False without a
+        ' database call.
+        If assemblyId <> Guid.Empty Then
+            Return AssemblyBO.GetShowInManagerReportValue(assemblyId)
+        Else
+            Return False
+        End If
+    End Function
+
+    Public Sub SetShowInManagerReport(show As Boolean, assemblyId As Guid)
+        ' For an unsaved meeting the value is silently dropped.
+        If assemblyId <> Guid.Empty Then
+            AssemblyBO.UpdateShowInManagerReportValue(show, assemblyId)
+            ' Statistics are counted only when the flag is turned on, never when it is cleared.
+            If show = True Then
+                DoSendStatisticToDatamart(DMStatisticSections.DMShowInManagerReport, Nothing)
+            End If
+        End If
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,6 @@
+Namespace CreditorClaims
+Partial Public Class AssemblyController
+    Inherits GridViewBase
+
+End Class
+End Namespace

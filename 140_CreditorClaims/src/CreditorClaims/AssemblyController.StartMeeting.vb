@@ -1,0 +1,534 @@
+Imports System.IO
+Imports GARTARO.AutomationEFRSB.Controllers
+Imports GARTARO.AutomationEFRSB.Forms
+Imports GARTARO.AutomationEFRSB.Models
+Imports GARTARO.Data.CS
+Imports GARTARO.Data.CS.CreditorMeeting
+Imports GARTARO.EFRSB.DB.Datasets
+Imports Interop.Datamart
+Imports Newtonsoft.Json
+Imports OBVEVO.Common
+Imports OBVEVO.Data
+Imports OBVEVO.Domain.CreditorMeetings.Document
+Imports OBVEVO.UIBase
+
+Namespace CreditorClaims
+    Partial Public Class AssemblyController
+
+        Inherits GridViewBase
+
+        ''' <summary>
+        ''' Определить количество работников или лиц, входящих в состав кредиторов для приглашения на собрание
+        ''' </summary>
+        ''' <returns>Количество работников или лиц, входящих в состав кредиторов для приглашения на собрание</returns>
+        Public Function GetWorkersForMembers(assemblyDate_json As String) As String
+
+            Logger.WarnFormat("AssemblyController начали выполнение GetWorkersForMembers")
+            ' The argument must be a JSON date token with its quotes, not a bare date text.
+            ' Anything else makes DeserializeObject throw.
+            Dim assemblyDate As DateTime = JsonConvert.DeserializeObject(Of DateTime)(assemblyDate_json)
+            ' Workers are looked up by debtor. The creditor and representative lists are looked up
+            ' by manager procedure.
+            Return OBVEVO.Model.Assembly.JsonDBFactory.GetWorkersForMembers(AMAState.DebtorID, assemblyDate)
+        End Function
+
+        ''' <summary>
+        ''' Получить список соответствующих типу сборки кредиторов
+        ''' </summary>
+        ''' <param name="dificationId">Идентификатор собрания</param>
+        ''' <returns>Список соответствующих типу сборки кредиторов</returns>
+        Public Function GetBuilderCreditorsForMembers(dificationId As Guid, assemblyDate_json As String) As String
+
+            Logger.WarnFormat("AssemblyController начали выполнение GetBuilderCreditorsForMembers")
+            Dim assemblyDate As DateTime = JsonConvert.DeserializeObject(Of DateTime)(assemblyDate_json)
+            Return OBVEVO.Model.Assembly.JsonDBFactory.GetBuilderCreditorsForMembers(AMAState.ManProcId, dificationId, assemblyDate)
+        End Function
+
+        ''' <summary>
+        ''' Получить список соответствующих типу сборки кредиторов с лицами на уведомление
+        ''' </summary>
+        ''' <param name="dificationId">Идентификатор собрания</param>
+        ''' <returns>Список соответствующих типу сборки кредиторов с лицами на уведомление</returns>
+        Public Function GetBuilderCreditorsForNotification(dificationId As Guid, assemblyDate_json As String) As String
+
+            Logger.WarnFormat("AssemblyController начали выполнение GetBuilderCreditorsForNotification")
+            Dim assemblyDate As DateTime = JsonConvert.DeserializeObject(Of DateTime)(assemblyDate_json)
+            Return OBVEVO.Model.Assembly.JsonDBFactory.GetBuilderCreditorsForNotification(AMAState.ManProcId, dificationId, assemblyDate)
+        End Function
+
+        ''' <summary>
+        ''' Получить список представителей
+        ''' </summary>
+        ''' <returns>Список представителей</returns>
+        Public Function GetRepresentatives() As String
+
+            Logger.WarnFormat("AssemblyController начали выполнение GetRepresentatives")
+            Return OBVEVO.Model.Assembly.JsonDBFactory.GetRepresentatives(AMAState.ManProcId)
+        End Function
+
+        ''' <summary>
+        ''' Задать вид генерации документов
+        ''' </summary>
+        ''' <param name="banAny">True - генерировать все документы в одном пакете. 
+        ''' False  - разбить по лицам, которые еще не получили уведомление ранее, в пределах интервала.</param>
+        Public Sub SetDocumentsGenerationType(banAny As Boolean)
+            Logger.WarnFormat("AssemblyController начали выполнение SetDocumentsGenerationType")
+            ' This is one shared setting. True puts all documents in one package, and False splits
+            ' them by people not yet notified within the interval.
+            Settings.Instance.ASomeContactInPackage = banAny
+            Logger.WarnFormat("AssemblyController закончили выполнение SetDocumentsGenerationType")
+        End Sub
+
+        ''' <summary>
+        ''' Получить вид генерации документов
+        ''' </summary>
+        ''' <returns></returns>
+        Public Function GetDocumentsGenerationType() As Boolean
+            Logger.WarnFormat("AssemblyController начали выполнение GetDocumentsGenerationType")
+            Logger.WarnFormat("AssemblyController закончили выполнение GetDocumentsGenerationType")
+            Return Settings.Instance.ASomeContactInPackage
+        End Function
+
+        Public Sub GenerateAssemblyDocuments(printMembersJson As String, Optional eEfrsbSetting As Boolean = False)
+            Dim documentType = Guid.Empty
+            Dim actionId = Guid.Empty
+            ' Templates are chosen by the parent procedure when the manager procedure row has one.
+            ' Otherwise the current procedure is used. So a child procedure gets the notice
+            ' wording of its parent stage.
+            Dim mpDs = BO.ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
+            Dim procId As Guid = AMAState.ProcedureID
+            If mpDs.ManagerProcedure.Count > 0 Then
+                If Not mpDs.ManagerProcedure(0).Isp_parent_idNull Then
+                    procId = mpDs.ManagerProcedure(0).p_parent_id
+                End If
+            End If
+
+            Dim currAssemblySource As AssemblyAdapter = CurrentState.AssemblySourceCache
+
+            If AssemblyType = BO.AssemblyType.CreditorCollege Then
+                If DBCommon.ProcedureForPhysical(procId) Then
+                    documentType = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.PhysicalPerson)
+                Else
+                    documentType = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.UnPhysicalPerson)
+                End If
+            ElseIf AssemblyType = BO.AssemblyType.Debtor Then
+                '1)	После нажатия пользователем кнопки "Печать", если собрание имеет вид "Собрание работников должника" или "Собрание представителей участников должника" в соответствии с номером этапа дела о банкротстве пользователю выводится уведомление. 
+                Select Case procId
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Supervision), DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankSupervision)
+                        If currAssemblySource.IsAbsentee Then
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeSupervision)
+                        Else
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblySupervision)
+                        End If
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.External), DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRecovery)
+                        If currAssemblySource.IsAbsentee Then
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeExternal)
+                        Else
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyExternal)
+                        End If
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Realization), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProceduresMfo)
+                        If currAssemblySource.IsAbsentee Then
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeRealization)
+                        Else
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyRealization)
+                        End If
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankruptcy), DBCommon.GetGuid(DBCommon.ManagerProcedureType.StartProduce)
+                        If currAssemblySource.IsAbsentee Then
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeBankruptcy)
+                        Else
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyBanktucy)
+                        End If
+                    Case (DBCommon.GetGuid(DBCommon.ManagerProcedureType.Mirovoye))
+                        If currAssemblySource.IsAbsentee Then
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeWorldRules)
+                        Else
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyWorldRules)
+                        End If
+                    Case (DBCommon.GetGuid(DBCommon.ManagerProcedureType.Reorganization))
+                        If currAssemblySource.IsAbsentee Then
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeReorganization)
+                        Else
+                            documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyReorganization)
+                        End If
+                End Select
+            ElseIf AssemblyType = BO.AssemblyType.Shareholders Then
+                '3)	Для собрания учредителей должника (участников должника) при нажатии на кнопку "Печать" должно формироваться уведомление "Задание ВПакет Собрание уведомление собрание учредителей.docx"
+                documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyParticipants)
+            Else
+                '4)	Для остальных собраний при нажатии на кнопку "Печать" в зависимости от номера этапа дела о банкротстве пользователю выводится уведомление.
+                If currAssemblySource.IsAbsentee Then
+                    If DBCommon.ProcedureForPhysical(procId) Then
+                        documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyAbsenteeObservation)
+                    Else
+                        documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyAbsenteeExternal)
+                    End If
+                Else
+                    ' In-person meetings pick the template by procedure stage. Stages are grouped
+                    ' in pairs that share one template.
+                    If (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Supervision)) OrElse
+                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankSupervision)) Then
+                        documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblySupervision)
+                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.External)) OrElse
+                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRecovery)) Then
+                        documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyExternal)
+                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Realization)) OrElse
+                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProceduresMfo)) Then
+                        documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyRealization)
+                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankruptcy)) OrElse
+                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.StartProduce)) Then
+                        documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyBankrupct)
+                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Mirovoye)) Then
+                        documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyGlobalRule)
+                    ElseIf procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Reorganization) Then
+                        documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyReorganization)
+                    ElseIf procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
+                        documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyReorganization)
+                    End If
+                    ' Statistics are sent only on this branch: non-absentee meetings that are not
+                    ' committee, worker or shareholder meetings. They are sent even when no stage
+                    ' matched above.
+                    CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.PrintNoticeofMeeting, Nothing)
+                End If
+            End If
+
+            Try
+                ' This lookup runs before the Guid.Empty check. Any failure here, including
+                ' indexing (0) of an empty result, ends in the catch below with the "template not
+                ' found" alert and no form.
+                actionId = BO.ActionDocumentBO.GetByDocumentAndProcedure(AMAState.ProcedureID, documentType).ActionDocument(0).action_id
+                If documentType <> Guid.Empty Then
+                    Dim dg As DocumentGroupValuesDS.DocumentGroupValuesRow
+                    dg = BO.DocumentGroupValuesBO.GetByDocumentIdAndActionID(documentType, actionId).DocumentGroupValues(0)
+
+                    'Устанавливаем дату 
+                    If GetCurrentAssemblyDate(AssemblyType) <> currAssemblySource.AssemblyDate Then
+                        BO.ManagerProcedureBO.SetCurrentAssemblyDate(WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, currAssemblySource.AssemblyDate, False)
+                        BO.ManagerProcedureBO.SetCurrentAssemblyIdByType(WorkspaceState.CurrentManagerId, AMAState.ProcedureID,
+                            AMAState.DebtorID, currAssemblySource.AssemblyID, AssemblyType)
+                    End If
+
+                    ' The callback passes printMembersJson unchanged into SortParticipantGroups.
+                    ' It is called with the form that is being created.
+                    Dim LargerForm As New ActionDocumentForm(AMAState.ManProcId,
+                        dg.action_id, dg.document_id, View, True, Nothing,
+                        Sub(form) SortParticipantGroups(form, printMembersJson), "")
+                    ' Only a True argument changes the setting. False leaves the user's saved
+                    ' choice alone. The change goes to the shared Settings instance, so it stays
+                    ' in force for later generations.
+                    If eEfrsbSetting Then
+                        Settings.Instance.ASomeContactInPackage = eEfrsbSetting
+                    End If
+                    LargerForm.ShowDialog(View)
+                End If
+            Catch ex As Exception
+                Alert.Error("Не найден шаблон документа", ex)
+            End Try
+
+        End Sub
+
+        ''' <summary>
+        ''' An empty or missing path returns String.Empty and creates nothing. If creating the
+        ''' folder fails, the exception reaches the caller.
+        ''' </summary>
+        Public Function EnsureAttachedFilesPath() As String
+            Dim path As String = AttachedFile.AttachedFileHelper.GetCurrentFilesPath(AMAState.ManProcId, AssemblyType)
+            If Not String.IsNullOrEmpty(path) AndAlso Not Directory.Exists(path) Then Directory.CreateDirectory(path)
+            Return IIf(String.IsNullOrEmpty(path), String.Empty, path)
+        End Function
+
+        ''' <summary>
+        ''' Выбор пути к папке с уведомлениями
+        ''' </summary>
+        ''' <param name="itemParams"></param>
+        ''' <returns>Путь к папке с уведомлениями</returns>
+        Public Function SelectFolder(itemParams As String) As String
+            Dim result As String = String.Empty
+            Dim fld = New FolderBrowserDialog
+            ' The dialog starts at AFMRoot only when that folder exists. Otherwise it uses its
+            ' default location.
+            If Directory.Exists(Settings.Instance.AFMRoot) Then
+                fld.SelectedPath = Settings.Instance.AFMRoot
+            End If
+            Dim dr = fld.ShowDialog
+            ' Cancel, or OK with no folder chosen, returns String.Empty.
+            If dr = DialogResult.OK AndAlso Not String.IsNullOrEmpty(fld.SelectedPath) Then
+                result = fld.SelectedPath
+            End If
+            Return result
+        End Function
+        ''' <summary>
+        ''' Проверяем наличие папки
+        ''' </summary>
+        ''' <param name="itemParams"></param>
+        ''' <returns></returns>
+        ''' <remarks></remarks>
+        Public Function PathExistsOrEmpty(itemParams As String) As Boolean
+            ' In VB string comparison, Nothing equals String.Empty. So both an empty and a null
+            ' path count as acceptable.
+            If itemParams = String.Empty Then
+                Return True
+            End If
+            Return Directory.Exists(itemParams)
+        End Function
+        ''' <summary>
+        ''' Открывает папку с уведомлениями для собрания
+        ''' </summary>
+        ''' <param name="itemParams"></param>
+        ''' <remarks></remarks>
+        Public Sub OpenPath(itemParams As String)
+            ' Starting a folder path opens it in the Windows shell. A path that does not exist
+            ' throws here.
+            System.Diagnostics.Process.Start(itemParams)
+        End Sub
+        ''' <summary>
+        ''' Проверяет существование папки
+        ''' </summary>
+        ''' <param name="itemParams">Путь к папке</param>
+        ''' <returns>Существование папки</returns>
+        Public Function CreateMissingFolder(itemParams As String) As Boolean
+            ' Only the last path segment is shown to the user, not the full path.
+            Dim dialogResult = Alert.OkCancel(Nothing, String.Format("Папки с названием {0} не существует. Создать и продолжить?", Path.GetFileName(itemParams)))
+            If dialogResult Then
+                Try
+                    Directory.CreateDirectory(itemParams)
+                Catch ex As Exception
+                    Dim mess = String.Format("Не удалось создать путь {0}", itemParams)
+                    Alert.ErrorMessage(Nothing, ex)
+                    TypeLogger.Error(mess, ex)
+                End Try
+                ' The result reflects whether the folder exists after the attempt. A failed create
+                ' has already shown the error and returns False.
+                Return Directory.Exists(itemParams)
+            Else
+                Return False
+            End If
+        End Function
+        ''' <summary>
+        ''' Подсчёт файлов, путь которых содержит заданную строку
+        ''' </summary>
+        ''' <param name="path"></param>
+        ''' <param name="FilePath"></param>
+        ''' <returns></returns>
+        ''' <remarks></remarks>
+        Private Function CountFilesContaining(ByRef path As String, ByRef FilePath As String) As String
+            Dim Files As New List(Of String)()
+
+            ' Only the top-level files are scanned. The match is a case-sensitive substring of the
+            ' full path, directory included. With path "C:\N" and FilePath "abc", "C:\N\abc1.docx"
+            ' matches and "C:\N\x.docx" does not, giving "1". If FilePath occurs in the directory
+            ' part, every file counts.
+            For Each name In Directory.GetFiles(path)
+                If name.Contains(FilePath) Then
+                    Files.Add(name)
+                End If
+            Next
+
+            Return Files.Count.ToString
+        End Function
+
+        Public Sub PrintEnvelopes(membersChoosed As String)
+            ' A JSON "null" gives Nothing here, and GroupBy then throws. An empty array leads to
+            ' an empty preview.
+            Dim printMembersList As PrintMemberInfo() = JsonConvert.DeserializeObject(Of PrintMemberInfo())(membersChoosed)
+
+            Dim printMembersGroupByStatus = printMembersList.GroupBy(Function(item) item.PrintStatusCode)
+
+            ' print envelope
+            If printMembersGroupByStatus IsNot Nothing Then
+                ' ShortNameKA and ShortNameUF both print the debtor's short name, and any other
+                ' setting prints the full name. IIf evaluates both names before choosing.
+                Dim envelopeFrom As String = IIf(Settings.Instance.EnvelopeFrom = Settings.EnvelopeFromEnum.ShortNameKA OrElse Settings.Instance.EnvelopeFrom = Settings.EnvelopeFromEnum.ShortNameUF, AMAState.DebtorShortName, AMAState.DebtorName).ToString
+
+                Dim envelopesData = New List(Of GALRIRIX.PrintEnvelope.Data)
+
+                ' Group keys are compared as exact, case-sensitive strings. Any status other than
+                ' the two below is treated as a contact and looked up by MemberId.
+                For Each status In printMembersGroupByStatus
+                    Select Case status.Key
+                        Case "представитель"
+                            For Each representativeId In status.[Select](Function(c) c.RepresentativeId)
+                                ' Representatives no longer found in the database are skipped
+                                ' silently. Contacts below are handled the same way.
+                                Dim repstrow = BO.AssemblyRepresentativeBO.GetByID(representativeId).AssemblyRepresentative.FirstOrDefault
+                                If repstrow IsNot Nothing Then
+                                    envelopesData.Add(EnvelopeBuilder.CreateFromRepresentative(WorkspaceState.CurrentManagerId, AMAState.ProcedureID,
+                                         envelopeFrom, repstrow, AddressKind.DefaultAddress, AMAState.DebtorID))
+                                End If
+                            Next
+                        Case "Комитет кредиторов"
+                            ' Committee members are printed from the name and address in the JSON.
+                            ' No database lookup is made, so the address is whatever the caller
+                            ' sent.
+                            For Each auditMember In status
+                                envelopesData.Add(EnvelopeBuilder.CreateFromRawAddress(WorkspaceState.CurrentManagerId, AMAState.ProcedureID,
+                                         envelopeFrom, auditMember.FullName, auditMember.Address, AddressKind.DefaultAddress, AMAState.DebtorID))
+                            Next
+                        Case Else
+                            For Each contactId In status.[Select](Function(c) c.MemberId)
+                                Dim contact = BO.ContactBO.GetById(contactId, Nothing).Contact.FirstOrDefault
+                                If contact IsNot Nothing Then
+                                    envelopesData.Add(EnvelopeBuilder.CreateFromContact(WorkspaceState.CurrentManagerId, AMAState.ProcedureID,
+                                             envelopeFrom, contact, AddressKind.DefaultAddress, AMAState.DebtorID))
+                                End If
+                            Next
+                    End Select
+                Next
+
+                ' print
+                GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.ShowPrintPreview(AMAState.MainForm, envelopesData.ToArray)
+            End If
+        End Sub
+        Public Function EditEfrsbMessage() As DataAboutMessageEfrsbModel
+
+            Dim CurrentAssemblyAdapter As AssemblyAdapter = CurrentState.AssemblySourceCache
+            Dim demandRow = GetEfrsbDemandRow()
+
+            ' False marks this as the meeting message. When no row exists yet, the model is filled
+            ' from the assembly row.
+            Dim demandModel = DataAboutMessageEfrsbController.GetDataFromRowOrNew(demandRow, CurrentAssemblyAdapter.GetAssemblyRow, False)
+
+            Dim postMessage = New App.Messaging.PostMessageService()
+
+            Dim formEfrsbSetting = New FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting()
+            ' Once MaxSupportDate has passed, the form opens without the find-by-message-number
+            ' button.
+            If WorkspaceState.MaxSupportDate < DateTime.Now Then
+                'при загрузке сообщения из сообщения убираем кнопку поиска по номеру сообщения
+                formEfrsbSetting.HideFindByMessageNumberBtn = True
+            End If
+
+            Dim resultDemandModel = DataAboutMessageEfrsbController.OpenFormDataAboutMessageEfrsb(demandModel, postMessage, formEfrsbSetting, AMAState.MainForm)
+
+            ' A Nothing result means the form was cancelled. The cached row and the database are
+            ' left unchanged.
+            If resultDemandModel IsNot Nothing Then
+                ' A row is created only on the first save. Later edits overwrite the existing row
+                ' in place.
+                If demandRow Is Nothing Then
+                    demandRow = CurrentAssemblyAdapter.CacheEfrsbDemandDS.EfrsbDemand.NewEfrsbDemandRow()
+                    DataAboutMessageEfrsbController.SetDataInRowFromDataEfrsbModel(demandRow, resultDemandModel)
+                    demandRow.id = Guid.NewGuid()
+                    demandRow.item_id = CurrentAssemblyAdapter.AssemblyID
+                    CurrentAssemblyAdapter.CacheEfrsbDemandDS.EfrsbDemand.AddEfrsbDemandRow(demandRow)
+                Else
+                    DataAboutMessageEfrsbController.SetDataInRowFromDataEfrsbModel(demandRow, resultDemandModel)
+                End If
+
+                ' This saves every pending change in the cached EfrsbDemand dataset, not just this
+                ' row.
+                SaveEfrsbDemands()
+
+                Return resultDemandModel
+            End If
+
+            Return Nothing
+        End Function
+        Public Sub SaveEfrsbDemands()
+            EfrsbDemandController.UpdateAll(CurrentState.AssemblySourceCache.CacheEfrsbDemandDS, OBVEVO.Data.DB.g_Connection, Nothing)
+        End Sub
+
+        Public Function GetEfrsbDemandRow() As EfrsbDemandDS.EfrsbDemandRow
+            Return CurrentState.AssemblySourceCache.GetEfrsbDemandRow
+        End Function
+
+        ''' <summary>
+        ''' Получение ссылки на сообщение 
+        ''' </summary>
+        Public Function GetEfrsbDataLinkText() As String
+            Dim demandRow = GetEfrsbDemandRow()
+            ' Before any message row has been saved, the link text is built from the assembly row
+            ' itself.
+            If demandRow Is Nothing Then
+                Return DataAboutMessageEfrsbController.GetAssemblyEfrsbDataLinkText(CurrentState.AssemblySourceCache.GetAssemblyRow, False)
+            Else
+                Return DataAboutMessageEfrsbController.GetEfrsbDataLinkText(demandRow)
+            End If
+        End Function
+
+
+        Private Shared Sub ShowEfrsbRequirementNotice(tAssemblyType As BO.AssemblyType, Optional troller As IWin32Window = Nothing)
+            Dim message As String
+            Select Case tAssemblyType
+                Case BO.AssemblyType.CreditorCollege
+                    ' Committee sessions get the wording for a session. Debtor meetings and all
+                    ' other kinds get the same message about a meeting.
+                    message =
+                        $"Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее заседание комитета кредиторов имело статуc {ControlChars.Quote}Проведено{ControlChars.Quote} или {ControlChars.Quote}Не состоялось{ControlChars.Quote}"
+
+                Case BO.AssemblyType.Debtor
+                    message =
+                        $"Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее собрание имело статуc {ControlChars.Quote}Проведено{ControlChars.Quote} или {ControlChars.Quote}Не состоялось{ControlChars.Quote}"
+
+
+                Case Else
+                    message =
+                        $"Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее собрание имело статуc {ControlChars.Quote}Проведено{ControlChars.Quote} или {ControlChars.Quote}Не состоялось{ControlChars.Quote}"
+            End Select
+            Alert.Info(troller, message)
+        End Sub
+
+        Public Function EditResultEfrsbMessage() As DataAboutMessageEfrsbModel
+
+            'Данные о сообщении ввод 
+            Dim CurrentAssemblyAdapter As AssemblyAdapter = CurrentState.AssemblySourceCache
+
+            ' Absentee creditor committee sessions take the empty branch, which skips the status
+            ' check. Every other meeting needs Done or Incomplete before its result message can be
+            ' edited.
+            If CurrentAssemblyAdapter.Type = BO.AssemblyType.CreditorCollege AndAlso CurrentAssemblyAdapter.IsAbsentee Then
+            ElseIf CurrentAssemblyAdapter.Done = False And CurrentAssemblyAdapter.Incomplete = False Then
+                'Если собрание не имеет статуса «Проведено» или «Не состоялось» выводится сообщение
+                ShowEfrsbRequirementNotice(CurrentAssemblyAdapter.Type, AMAState.MainForm)
+                ' Nothing means nothing was opened or saved. This is the same value returned when
+                ' the user cancels the form.
+                Return Nothing
+            End If
+
+            Dim resultDemandRow = GetResultEfrsbDemandRow()
+            ' True selects the result-message data for the meeting. The first message uses False,
+            ' and its rows live in a separate cached dataset.
+            Dim resultDemandModel = DataAboutMessageEfrsbController.GetDataFromRowOrNew(resultDemandRow, CurrentAssemblyAdapter.GetAssemblyRow, True)
+
+            Dim resultPostMessage = New App.Messaging.PostMessageService()
+
+            Dim formEfrsbSetting = New FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting()
+            If WorkspaceState.MaxSupportDate < DateTime.Now Then
+                'при загрузке сообщения из сообщения убираем кнопку поиска по номеру сообщения
+                formEfrsbSetting.HideFindByMessageNumberBtn = True
+            End If
+            Dim responseModel = DataAboutMessageEfrsbController.OpenFormDataAboutMessageEfrsb(resultDemandModel, resultPostMessage, formEfrsbSetting, AMAState.MainForm)
+
+            If responseModel IsNot Nothing Then
+                ' A result row is created only after the form returns a model. Cancelling never
+                ' adds an empty row.
+                If resultDemandRow Is Nothing Then
+                    resultDemandRow = CurrentAssemblyAdapter.CacheResultEfrsbDemandDS.EfrsbDemand.NewEfrsbDemandRow()
+                    DataAboutMessageEfrsbController.SetDataInRowFromDataEfrsbModel(resultDemandRow, responseModel)
+                    ' A new row gets its own id, and item_id ties it to the current assembly. The
+                    ' row must be added to the table, or UpdateAll would not insert it.
+                    resultDemandRow.id = Guid.NewGuid()
+                    resultDemandRow.item_id = CurrentAssemblyAdapter.AssemblyID
+                    CurrentAssemblyAdapter.CacheResultEfrsbDemandDS.EfrsbDemand.AddEfrsbDemandRow(resultDemandRow)
+                Else
+                    DataAboutMessageEfrsbController.SetDataInRowFromDataEfrsbModel(resultDemandRow, responseModel)
+                End If
+
+                SaveResultEfrsbDemands()
+
+                Return responseModel
+            End If
+
+            Return Nothing
+
+        End Function
+
+        Public Sub SaveResultEfrsbDemands()
+            EfrsbDemandController.UpdateAll(CurrentState.AssemblySourceCache.CacheResultEfrsbDemandDS, OBVEVO.Data.DB.g_Connection, Nothing)
+        End Sub
+
+        Public Function GetResultEfrsbDemandRow() As EfrsbDemandDS.EfrsbDemandRow
+            Return CurrentState.AssemblySourceCache.GetResultEfrsbDemandRow
+        End Function
+
+    End Class
+End Namespace

@@ -1,0 +1,554 @@
+Imports OBVEVO.Data
+Imports OBVEVO.Data.BO
+Imports OBVEVO.Data.DBCommon
+Imports OBVEVO.Domain
+Imports OBVEVO.Domain.Declension
+Imports OBVEVO.Common
+Imports OBVEVO.Common.StringUtils
+Imports Interop.Datamart
+Imports OBVEVO.UIBase
+Imports log4net
+Imports GARTARO.Data.CS.FedresursMessages.Model
+Imports GARTARO.Data.CS.FedresursMessages.Interfaces
+Imports GARTARO.NameDeclension.Core
+
+Namespace CreditorClaims
+
+    ''' <summary>
+    ''' This class opens the property dialogs for the message preparation screen. Each method
+    ''' returns JSON built from the confirmed data, or an empty string.
+    ''' </summary>
+    Public Class FedresursMessagePrepareBridge
+        Implements IFedresursMessagePrepareBridge
+
+        ''' <summary>
+        ''' One shared logger serves all instances. Every failure is logged with the full exception
+        ''' text.
+        ''' </summary>
+        Public Shared Log As ILog = LogManager.GetLogger(GetType(FedresursMessagePrepareBridge))
+
+        Public Function OpenDebtorProps(manProcId As Guid) As String Implements IFedresursMessagePrepareBridge.OpenDebtorProps
+            Try
+                Dim frmDebtorProps As DebtorForm = New DebtorForm(manProcId)
+                If (frmDebtorProps.ShowDialog() = Windows.Forms.DialogResult.OK) Then
+                    ' ManagerProcedure(0) throws when the id has no procedure row. The catch below
+                    ' logs this and the caller gets an empty string.
+                    Dim id As String = DBCommon.GetShortCurrentProcedureName(GetProcedureType(ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0).procedure_id, Nothing))
+                    Dim debtorJson As String = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.Collections.DebtorRef(Of Debtor)(ConvertDebtorInfoTexttoDebtor(frmDebtorProps.DebtorRow, id)))
+                    Return debtorJson
+                End If
+            Catch ex As Exception
+                Log.ErrorFormat("Ошибка при открытии формы свойств должника: {0}", ex)
+            End Try
+            ' An empty string is returned both when the dialog is cancelled and when anything
+            ' fails. The caller cannot tell the two apart.
+            Return String.Empty
+        End Function
+
+        Public Function OpenDebtorProps(manProcId As Guid, cal_group_title As String) As String Implements IFedresursMessagePrepareBridge.OpenDebtorProps
+            Try
+                Dim frmDebtorProps As DebtorForm = New DebtorForm(manProcId, cal_group_title)
+                If (frmDebtorProps.ShowDialog() = Windows.Forms.DialogResult.OK) Then
+                    Dim id As String = DBCommon.GetShortCurrentProcedureName(GetProcedureType(ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0).procedure_id, Nothing))
+                    Dim debtorJson As String = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.Collections.DebtorRef(Of Debtor)(ConvertDebtorInfoTexttoDebtor(frmDebtorProps.DebtorRow, id)))
+                    Return debtorJson
+                End If
+            Catch ex As Exception
+                Log.ErrorFormat("Ошибка при открытии формы свойств должника: {0}", ex)
+            End Try
+            Return String.Empty
+        End Function
+
+        ''' <summary>
+        ''' This builds the debtor part of the message from the edited row. Fields whose columns are
+        ''' null keep empty strings or model defaults.
+        ''' </summary>
+        Private Function ConvertDebtorInfoTexttoDebtor(ueInfoText As DeptorDS.DeptorRow, dificationId As String) As Debtor
+            Dim debtorModel = New Debtor()
+            ' The declension data is fetched for every code but used only for "РД".
+            Dim fioDeclension = BO.DebtorDeclension.GetNameDeclension(ueInfoText)
+
+            If (Not ueInfoText.IsogrnNull) Then
+                debtorModel.Ogrn = ueInfoText.ogrn
+            End If
+            If (Not ueInfoText.IsinnNull()) Then
+                debtorModel.Inn = ueInfoText.inn
+            End If
+            If (Not ueInfoText.IssnilsNull()) Then
+                debtorModel.Snils = ueInfoText.snils
+            End If
+
+            Dim postIndex As String = String.Empty
+            Dim region As String = String.Empty
+            Dim city As String = String.Empty
+            Dim streetAddress As String = String.Empty
+            If (Not ueInfoText.Ispost_indexNull()) Then
+                postIndex = ueInfoText.post_index
+            End If
+            If (Not ueInfoText.Isregion1Null) Then
+                region = ueInfoText.region1
+            End If
+            If (Not ueInfoText.IscityNull) Then
+                city = ueInfoText.city
+            End If
+            If (Not ueInfoText.Isa_addressNull) Then
+                streetAddress = ueInfoText.a_address
+            End If
+
+            ' The short procedure code drives every branch below. "РД" and "РИ" take last, first
+            ' and middle names, birth data and previous names. Other codes use the single name
+            ' field.
+            Select Case dificationId
+                Case "РД", "РИ"
+                    ' The fallback applies only when all four address parts are empty. Then
+                    ' region2 alone becomes the address and IsAddressFact is True. If any part is
+                    ' present, the full address is built and IsAddressFact is False.
+                    If (String.IsNullOrEmpty(postIndex) And String.IsNullOrEmpty(region) And String.IsNullOrEmpty(city) And String.IsNullOrEmpty(streetAddress)) Then
+                        If (ueInfoText.Isregion2Null()) Then
+                            debtorModel.Address = String.Empty
+                        Else
+                            debtorModel.Address = ueInfoText.region2
+                        End If
+                        debtorModel.IsAddressFact = True
+                    Else
+                        debtorModel.Address = GetFullAddress(postIndex, region, city, streetAddress)
+                        debtorModel.IsAddressFact = False
+                    End If
+
+                ' For other codes IsAddressFact is not set and keeps the model default.
+                Case Else
+                    debtorModel.Address = GetFullAddress(postIndex, region, city, streetAddress)
+            End Select
+
+            Select Case dificationId
+                Case "РД", "РИ"
+                    Dim lastName = String.Empty
+                    Dim firstName = String.Empty
+                    Dim middleName = String.Empty
+                    If (Not ueInfoText.Islast_nameNull()) Then
+                        lastName = ueInfoText.last_name
+                    End If
+                    If (Not ueInfoText.Isfirst_nameNull()) Then
+                        firstName = ueInfoText.first_name
+                    End If
+                    If (Not ueInfoText.Ismiddle_nameNull()) Then
+                        middleName = ueInfoText.middle_name
+                    End If
+                    debtorModel.Title = FullName(firstName, middleName, lastName)
+                ' This empty title is a placeholder for the other codes. The case block below
+                ' overwrites it from the single name field, so that block must stay after this
+                ' one.
+                Case Else
+                    debtorModel.Title = String.Empty
+            End Select
+
+
+            'Название(в родительном Падеже)
+            Select Case dificationId
+                Case "РД"
+                    If (String.IsNullOrEmpty(debtorModel.Title)) Then
+                        debtorModel.TitleRodPadezh = String.Empty
+                    Else
+                        debtorModel.TitleRodPadezh = DeclensionUtils.GetFullName(fioDeclension, Padezh.Padezh1)
+                    End If
+                Case "РИ"
+                    If (String.IsNullOrEmpty(debtorModel.Title)) Then
+                        debtorModel.TitleRodPadezh = String.Empty
+                    Else
+                        ' For "РИ" the title is copied without declension. Only "РД" goes through
+                        ' the declension data.
+                        debtorModel.TitleRodPadezh = debtorModel.Title
+                    End If
+                Case Else
+                    If (ueInfoText.IsnameNull()) Then
+                        debtorModel.Title = String.Empty
+                        debtorModel.TitleRodPadezh = String.Empty
+                    Else
+                        debtorModel.Title = GetTextToPadezh(ueInfoText.name, Padezh.Padezh1)
+                        debtorModel.TitleRodPadezh = GetTextToPadezh(ueInfoText.name, Padezh.Padezh1)
+                    End If
+            End Select
+
+            'Прежние наименования или ФИО
+            debtorModel.PreviousNames = String.Empty
+            Select Case dificationId
+                Case "РД", "РИ"
+                    ' The formulation is built only for a non-empty previous name list. A
+                    ' non-empty result is kept; otherwise PreviousNames stays as the empty string
+                    ' set just above.
+                    If (Not ueInfoText.Isprevious_fio_listNull) Then
+                        If (Not String.IsNullOrEmpty(ueInfoText.previous_fio_list)) Then
+                            Dim prevFioListText = Deptor.PreviousFIOFormulation.GetFullFormulation(ueInfoText, True)
+                            If (Not String.IsNullOrEmpty(prevFioListText)) Then
+                                debtorModel.PreviousNames = prevFioListText
+                            End If
+                        End If
+                    End If
+            End Select
+
+            'Дата и место рождения
+            Select Case dificationId
+                Case "РД", "РИ"
+                    ' Null birth date or place leaves the model defaults for "РД" and "РИ". Other
+                    ' codes get explicit empty strings.
+                    If (Not ueInfoText.Isdate_birthNull()) Then
+                        debtorModel.BirthDate = ueInfoText.date_birth.ToShortDateString
+                    End If
+                    If (Not ueInfoText.Isplace_birthNull) Then
+                        debtorModel.BirthPlace = ueInfoText.place_birth
+                    End If
+                Case Else
+                    debtorModel.BirthDate = String.Empty
+                    debtorModel.BirthPlace = String.Empty
+            End Select
+
+            'Текст начала процедуры
+            Select Case dificationId
+                ' Only "Н", "КП", "РД" and "РИ" get a start text. Any other code leaves
+                ' ProcBeginText at its model default.
+                Case "Н", "КП"
+                    debtorModel.ProcBeginText = "признано несостоятельным (банкротом), открыто конкурсное производство."
+                Case "РД", "РИ"
+                    debtorModel.ProcBeginText = "признан несостоятельным "
+                    ' When sex is False the feminine wording replaces the default. Both texts end
+                    ' with a space so following text can be appended directly.
+                    If (Not ueInfoText.sex) Then
+                        debtorModel.ProcBeginText = "признана несостоятельной "
+                    End If
+            End Select
+
+            Return debtorModel
+        End Function
+
+        Public Function OpenManagerProps(manProcId As Guid) As String Implements IFedresursMessagePrepareBridge.OpenManagerProps
+            Try
+                Dim manProc = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
+                Dim manId As Guid = manProc.manager_id
+                ' This overload passes False instead of a group title and shows no e-mail warning.
+                Dim frmManagerProps As FormManagerProps = New FormManagerProps(manId, False)
+                If (frmManagerProps.ShowDialog() = Windows.Forms.DialogResult.OK) Then
+                    Dim id As String = DBCommon.GetShortCurrentProcedureName(GetProcedureType(manProc.procedure_id, Nothing))
+                    Dim managerModel = ConvertManagerInfoTexttoManager(frmManagerProps.ManagerPropsRow, id)
+                    Dim manSRO = ConvertManagerTextToManagerSRO(frmManagerProps.ManagerPropsRow, id)
+                    ' Manager and SRO data are serialized together as one pair, so the caller
+                    ' receives both in a single JSON document.
+                    Dim jdoc As String = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.App.Hashing.ManagerPair(Of Manager, ManagerSRO)(managerModel, manSRO))
+                    Return jdoc
+                End If
+            Catch ex As Exception
+                Log.ErrorFormat("Ошибка при открытии формы свойств арбитражного управляющего: {0}", ex)
+            End Try
+            Return String.Empty
+        End Function
+
+        Public Function OpenManagerProps(manProcId As Guid, cal_group_title As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProps
+            Try
+                Dim manProc = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
+                Dim manId As Guid = manProc.manager_id
+                Dim frmManagerProps As FormManagerProps = New FormManagerProps(manId, cal_group_title)
+                ' The warning is shown only when the procedure itself holds a non-empty e-mail.
+                frmManagerProps.ShowEmailWarningText = (Not manProc.Ismanager_emailNull() AndAlso Not String.IsNullOrEmpty(manProc.manager_email))
+                If (frmManagerProps.ShowEmailWarningText) Then
+                    frmManagerProps.ShowEmailWarning("В сообщениях ЕФРСБ отображается эл. почта из свойств процедуры!")
+                End If
+                If (frmManagerProps.ShowDialog() = Windows.Forms.DialogResult.OK) Then
+                    Dim id As String = DBCommon.GetShortCurrentProcedureName(GetProcedureType(manProc.procedure_id, Nothing))
+                    Dim managerModel = ConvertManagerInfoTexttoManager(frmManagerProps.ManagerPropsRow, id)
+                    Dim manSRO = ConvertManagerTextToManagerSRO(frmManagerProps.ManagerPropsRow, id)
+                    Dim jdoc As String = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.App.Hashing.ManagerPair(Of Manager, ManagerSRO)(managerModel, manSRO))
+                    Return jdoc
+                End If
+            Catch ex As Exception
+                Log.ErrorFormat("Ошибка при открытии формы свойств арбитражного управляющего: {0}", ex)
+            End Try
+            Return String.Empty
+        End Function
+
+        ''' <summary>
+        ''' This builds the manager part, including the role wording chosen by procedure code and
+        ''' sex.
+        ''' </summary>
+        Private Function ConvertManagerInfoTexttoManager(ueInfoText As ManagerDS.ManagerRow, dificationId As String) As Manager
+            Dim managerModel = New Manager()
+            Dim lastName = String.Empty
+            Dim firstName = String.Empty
+            Dim middleName = String.Empty
+
+            If (Not ueInfoText.IslastnameNull()) Then
+                lastName = ueInfoText.lastname
+            End If
+            If (Not ueInfoText.IsfirstnameNull()) Then
+                firstName = ueInfoText.firstname
+            End If
+            If (Not ueInfoText.IsmiddlenameNull()) Then
+                middleName = ueInfoText.middlename
+            End If
+            managerModel.FullName = FullName(firstName, middleName, lastName)
+            If (Not ueInfoText.IsinnNull()) Then
+                managerModel.Inn = ueInfoText.inn
+            End If
+            ' A null SNILS becomes an empty string; otherwise FormatSnils formats the value.
+            managerModel.Snils = If(ueInfoText.IssnilsNull(), String.Empty, FormatSnils(ueInfoText.snils))
+            'Должность
+            Select Case dificationId
+                Case "Н"
+                    managerModel.Role = "Временным управляющим утвержден"
+                Case "ВУ"
+                    managerModel.Role = "Временным управляющим утвержден"
+                Case "КП"
+                    managerModel.Role = "Конкурсным управляющим утвержден"
+                Case "ОД"
+                    managerModel.Role = "Конкурсным управляющим утвержден"
+                Case "РД"
+                    managerModel.Role = "Финансовым управляющим утвержден"
+                Case "РИ"
+                    managerModel.Role = "Финансовым управляющим утвержден"
+                Case Else
+                    managerModel.Role = "Конкурсным управляющим утвержден"
+            End Select
+            ' The suffix completes the verb for sex: False gives "...утверждена " and True gives
+            ' "...утвержден ". Either way the role ends with a space.
+            If (Not ueInfoText.sex) Then
+                managerModel.Role += "а "
+            Else
+                managerModel.Role += " "
+            End If
+
+            'Адрес для почтовой корреспонденции
+            If (ueInfoText.Isc_addressNull()) Then
+                managerModel.PostAddress = GetFullAddress(ueInfoText.a_index, ueInfoText.a_region, ueInfoText.a_city, ueInfoText.a_address)
+            Else
+                managerModel.PostAddress = ueInfoText.c_address
+            End If
+
+            Return managerModel
+        End Function
+
+        ''' <summary>
+        ''' Missing SRO INN, OGRN and address become empty strings rather than nulls.
+        ''' </summary>
+        Private Function ConvertManagerTextToManagerSRO(ueInfoText As ManagerDS.ManagerRow, dificationId As String) As ManagerSRO
+            Dim manSRO = New ManagerSRO()
+            'cокращенное наименование организации саморегулируемой организации арбитражных управляющих,
+            'членом которой является арбитражный управляющий (в именительном падеже).
+            If (Not ueInfoText.IsshortsroNull()) Then
+                manSRO.Title = GetTextToPadezh(ueInfoText("shortsro").ToString(), Padezh.Padezh1)
+            Else
+                manSRO.Title = ManagerBO.GetSroNameToPadezh(ueInfoText("memberof").ToString(), Padezh.Padezh1)
+            End If
+
+            'ИНН СРО
+            If (Not ueInfoText.Issro_innNull()) Then
+                manSRO.Inn = ueInfoText.sro_inn
+            Else
+                manSRO.Inn = String.Empty
+            End If
+            'ОГРН СРО
+            If (Not ueInfoText.Issro_ogrnNull()) Then
+                manSRO.Ogrn = ueInfoText.sro_ogrn
+            Else
+                manSRO.Ogrn = String.Empty
+            End If
+            'Адрес СРО
+            If (Not ueInfoText.Issro_addressNull()) Then
+                manSRO.Address = ueInfoText.sro_address
+            Else
+                manSRO.Address = String.Empty
+            End If
+            Return manSRO
+        End Function
+
+
+        ''' <summary>
+        ''' The JSON holds message, procedure, case number, court, foundations, registry close and
+        ''' next session in one object.
+        ''' </summary>
+        Public Function OpenManagerProcedureProps(manProcId As Guid, cal_group_title As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProcedureProps
+            Try
+                ' The flag tells the procedure form which screen opened it.
+                Dim fedresursMessagesOpenLoginSettings = New ManagerProcedureForm.FormSettingFlagsState()
+                fedresursMessagesOpenLoginSettings.AddSettingFlag(ManagerProcedureForm.ProcedureOpenFlags.OpenFromFormFedresursMessagePrepare)
+
+                Dim frmProcedure = New ManagerProcedureForm(manProcId, cal_group_title, fedresursMessagesOpenLoginSettings)
+                If (frmProcedure.ShowDialog() = Windows.Forms.DialogResult.OK) Then
+                    ' All conversions below read the row returned by the form, so they carry the
+                    ' values as edited in the dialog.
+                    Dim manProc As ManagerProcedureDS.ManagerProcedureRow = frmProcedure.ManagerProcedurePropsRow
+                    Dim messageModel As Message = ConvertMessageTexttoMassege(manProc)
+                    Dim manProcedure As Procedure = ConvertProcicedureTextToProcedure(manProc)
+                    Dim courtCaseNumber As String = ConvertCourtCaseNumberToProsidureData(manProc)
+                    Dim courtModel = ConvertCourtInfoTextToCourt(manProc)
+                    Dim beginFoundationModel As BeginFoundation = ConvertBeginFoundationTextToBeginFoundation(manProc)
+                    Dim assignFoundationModel As AssignFoundation = ConvertAssignFoundationTextToAssignFoundation(manProc)
+                    Dim registryCloseModel As RegistryClose = ConvertRegistryCloseTextToRegistryClose(manProc)
+                    Dim nextSessionModel As NextSession = ConvertNextSessionTextToNextSession(manProc)
+                    Dim jdoc As String = Newtonsoft.Json.JsonConvert.SerializeObject(New MessageData With {
+                        .Message = messageModel,
+                        .Procedure = manProcedure,
+                        .CourtCaseNumber = courtCaseNumber,
+                        .Court = courtModel,
+                        .BeginFoundation = beginFoundationModel,
+                        .AssignFoundation = assignFoundationModel,
+                        .RegistryClose = registryCloseModel,
+                        .NextSession = nextSessionModel
+                    })
+                    Return jdoc
+                End If
+            Catch ex As Exception
+                Log.ErrorFormat("Ошибка при открытии формы свойств процедуры: {0}", ex)
+            End Try
+            Return String.Empty
+        End Function
+
+        Private Function ConvertMessageTexttoMassege(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As Message
+            Dim messageModel As Message = New Message
+
+            messageModel.MessageNumber = ueInfoText.fedresurs_number
+            messageModel.EditedText = String.Empty
+            ' The flag is derived only from the message number; no other field is checked.
+            messageModel.IsPublished = String.IsNullOrEmpty(messageModel.MessageNumber)
+            messageModel.MessageType = "arbitralDecree"
+            If (ueInfoText.Isfedresurs_dateNull) Then
+                messageModel.PublishDate = String.Empty
+            Else
+                ' ToShortDateString follows the current culture, so the date text in the JSON
+                ' depends on the machine's regional settings. The same holds for every date in
+                ' this class.
+                messageModel.PublishDate = ueInfoText.fedresurs_date.ToShortDateString
+            End If
+            Return messageModel
+        End Function
+
+        Private Function ConvertProcicedureTextToProcedure(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As Procedure
+            Dim manProcedure As Procedure = New Procedure
+
+            ' This uses the same short-code lookup as the debtor and manager conversions, so the
+            ' codes match across the JSON documents.
+            Dim dificationId As String = DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(ueInfoText.procedure_id, Nothing))
+            manProcedure.ProcedureType = dificationId
+            Return manProcedure
+        End Function
+
+        Private Function ConvertCourtCaseNumberToProsidureData(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As String
+            ' The case number is passed through unchanged.
+            Return ueInfoText.verdict_def_id
+        End Function
+
+        Private Function ConvertCourtInfoTextToCourt(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As Court
+            Dim courtModel As Court = New Court
+            ' This needs contact_id set on the row. Contact(0) throws when no contact is found,
+            ' and the caller's catch then turns that into an empty result.
+            Dim contact = ContactBO.GetById(ueInfoText.contact_id, Nothing).Contact(0)
+
+            If (Not contact.IslastnameNull) Then
+                courtModel.Title = contact.lastname
+                courtModel.TitleRodPadezh = GetTextToPadezh(contact.lastname, Padezh.Padezh1)
+            Else
+                courtModel.Title = String.Empty
+                courtModel.TitleRodPadezh = String.Empty
+            End If
+
+            ' An empty index with the short form gives an address without a postal index, which
+            ' the property name reflects.
+            courtModel.AddressWithoutIndex = OBVEVO.Common.StringUtils.Address(String.Empty, contact.region1, contact.city, contact.a_address, StringUtils.AddressForm.Short)
+            Return courtModel
+        End Function
+
+        Private Function ConvertBeginFoundationTextToBeginFoundation(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As BeginFoundation
+            ' The foundation type is copied as stored. Only the two dates get null handling.
+            Dim beginFoundationModel As BeginFoundation = New BeginFoundation With {.FoundationType = ueInfoText.beginFoundation}
+            If (ueInfoText.Isprocedure_startNull) Then
+                beginFoundationModel.DocDate = String.Empty
+            Else
+                beginFoundationModel.DocDate = ueInfoText.procedure_start.ToShortDateString
+            End If
+            If (ueInfoText.Isproc_start_resoluteNull) Then
+                beginFoundationModel.ResoluteDate = String.Empty
+            Else
+                beginFoundationModel.ResoluteDate = ueInfoText.proc_start_resolute.ToShortDateString
+            End If
+            Return beginFoundationModel
+        End Function
+
+        Private Function ConvertAssignFoundationTextToAssignFoundation(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As AssignFoundation
+            Dim assignFoundationModel As AssignFoundation = New AssignFoundation With {.FoundationType = ueInfoText.appointFoundation}
+            If (ueInfoText.Isassigned_manager_dateNull) Then
+                assignFoundationModel.DocDate = String.Empty
+            Else
+                assignFoundationModel.DocDate = ueInfoText.assigned_manager_date.ToShortDateString
+            End If
+            If (ueInfoText.Isassigned_manager_resoluteNull) Then
+                assignFoundationModel.ResoluteDate = String.Empty
+            Else
+                assignFoundationModel.ResoluteDate = ueInfoText.assigned_manager_resolute.ToShortDateString
+            End If
+            Return assignFoundationModel
+        End Function
+
+        Private Function ConvertRegistryCloseTextToRegistryClose(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As RegistryClose
+            Dim registryCloseModel As RegistryClose = New RegistryClose
+
+            If (Not ueInfoText.Isregistryclose_dateNull) Then
+                registryCloseModel.Date = ueInfoText.registryclose_date.ToShortDateString
+            Else
+                registryCloseModel.Date = String.Empty
+            End If
+
+            Return registryCloseModel
+        End Function
+
+        Private Function ConvertNextSessionTextToNextSession(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As NextSession
+            Dim nextSessionModel As NextSession = New NextSession
+
+            If (Not ueInfoText.Isnext_session_dateNull) Then
+                nextSessionModel.Date = ueInfoText.next_session_date.ToShortDateString
+                nextSessionModel.Hours = ueInfoText.next_session_date.Hour.ToString
+                nextSessionModel.Min = ueInfoText.next_session_date.Minute.ToString
+                ' The hour and minute are padded to two digits, so 9:05 gives "09" and "05". When
+                ' next_session_date is null, Date, Hours and Min keep the model defaults.
+                If (nextSessionModel.Hours.Length = 1) Then
+                    nextSessionModel.Hours = "0" & nextSessionModel.Hours
+                End If
+                If (nextSessionModel.Min.Length = 1) Then
+                    nextSessionModel.Min = "0" & nextSessionModel.Min
+                End If
+            End If
+
+            Return nextSessionModel
+        End Function
+
+        ''' <summary>
+        ''' This edits the court contact linked to the procedure and returns the court data read
+        ''' after the edit.
+        ''' </summary>
+        Public Function OpenCourtContactProps(manProcId As Guid, cal_group_title As String) As String Implements IFedresursMessagePrepareBridge.OpenCourtContactProps
+            Try
+                Dim manProc = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
+                ' Without a court contact id the dialog is never opened. The call logs the
+                ' procedure id and returns an empty string.
+                If (manProc.Iscontact_idNull) Then
+                    Log.ErrorFormat("Не указан идентификатор контрагента суда в процедуре, идентификатор: {0}", manProcId)
+                    Return String.Empty
+                End If
+                Dim frmContact = New ContactEditForm(manProc.contact_id, cal_group_title)
+                If (frmContact.ShowDialog() = Windows.Forms.DialogResult.OK) Then
+                    ' The court contact is read again by id after the dialog closes. The procedure
+                    ' row loaded before the dialog only supplies contact_id.
+                    Dim jdoc As String = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.Collections.CourtRef(Of Court)(ConvertCourtInfoTextToCourt(manProc)))
+                    Return jdoc
+                End If
+            Catch ex As Exception
+                Log.ErrorFormat("Ошибка при открытии формы контрагента суда: {0}", ex)
+            End Try
+            Return String.Empty
+        End Function
+
+        Public Sub SendDatamartStatistic(Sum As DMStatisticSections) Implements IFedresursMessagePrepareBridge.SendDatamartStatistic
+            ' This call is outside any Try, so an InvalidCastException from DirectCast reaches the
+            ' caller. That happens when the controller instance is not a StatisticsController.
+            DirectCast(AMABaseController.Instance, StatisticsController).DoSendStatisticToDatamart(Sum, Nothing)
+        End Sub
+    End Class
+
+
+End Namespace

@@ -1,0 +1,371 @@
+Option Explicit On
+Option Strict Off
+Imports OBVEVO.UIBase
+Imports OBVEVO.Common
+Imports OBVEVO.Data
+Imports OBVEVO.Data.BO
+Imports OBVEVO.Data.BO.FA
+Imports OBVEVO.Domain.FA
+Imports GARTARO.Domain
+Imports GARTARO.Data.CS.UserPermission
+Imports GARTARO.UserPermission
+Imports GARTARO.Common.CS
+Imports App.Balance
+
+Namespace CreditorClaims
+Public Class FinancialAnalysisController
+
+    Inherits GridViewBase
+
+    ''' <summary>
+    ''' Shared across all instances. Properties, balance filling, deletion and cloning all act on
+    ''' this id rather than taking one as a parameter.
+    ''' </summary>
+    Public Shared Property FinalaizID As Guid
+
+
+    ''' <summary>
+    ''' Constructor
+    ''' </summary>
+    Public Sub New(ByVal ueInfoText As IView)
+        MyBase.New(ueInfoText)
+        ' Each new controller replaces the shared instance, so the most recently constructed one
+        ' wins.
+        FAControllerInstance = Me
+    End Sub
+
+    ''' <summary>
+    ''' Создание экземпляра класса
+    ''' </summary>
+    Public Shared Sub CreateInstance(ByVal ueInfoText As IView)
+        FAControllerInstance = New FinancialAnalysisController(ueInfoText)
+    End Sub
+
+    ''' <summary>
+    ''' Экземпляр класса FAController
+    ''' </summary>
+    Public Shared Property FAControllerInstance As FinancialAnalysisController
+    
+    ''' <summary>
+    ''' Доступность команды
+    ''' </summary>
+    ''' <param name="dificationId">Идентификан иция действия</param>
+    ''' <returns>1 - Команда доступна, 0 - Команда не доступна</returns>
+    Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
+        Select Case dificationId
+            Case Else
+                Return MyBase.EnabledCommand(dificationId)
+        End Select
+    End Function
+
+    ''' <param name="dificationId">Идентификан иция действия</param>
+    Public Overrides Function CheckedCommand(ByVal dificationId As String) As Boolean
+        Return MyBase.CheckedCommand(dificationId)
+    End Function
+
+    ''' <param name="dificationId">Идентификан иция действия</param>
+    Public Overrides Sub DoCommand(ByVal dificationId As String)
+        ' EnabledCommand defers every id to the base class, so the base decides which commands are
+        ' ignored here.
+        If Not EnabledCommand(dificationId) Then
+            Return
+        End If
+        ' The Finally block always restores the cursor, even when a command throws. Exceptions end
+        ' in an error box and are not rethrown.
+        GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
+        Try
+            Select Case dificationId
+                Case "ServiceInstruction"
+                    System.Diagnostics.Process.Start(Interop.Instruction.InstructionUrlHelper.GetUrl(Interop.Instruction.InstructionUrlIds.ProcedureAction))
+                ' Several command ids lead to the same handler, so each alias must stay listed in
+                ' its Case.
+                Case "NewFinanaliz", "BInsert"
+                    CreateFinanaliz()
+
+                Case "ShowFinanalizProps", "BEnter", "DClick"
+                    ShowFinanalizProps()
+
+                Case "FinanalizData"
+                    FinanalizData()
+
+                Case "DeleteFinanaliz", "BDelete"
+                    DeleteFinanaliz()
+                Case "CloneFinanaliz"
+                    CloneFinanaliz()
+
+                Case "Refresh"
+                    ' For a physical debtor, a refresh reruns "ActionSection" instead of the base
+                    ' refresh.
+                    If AMAState.IsPhysicalDeptor Then
+                        MyBase.DoCommand("ActionSection")
+                    Else
+                        MyBase.DoCommand(dificationId)
+                    End If
+                Case Else
+                    MyBase.DoCommand(dificationId)
+            End Select
+        Catch ex As Exception
+            Alert.ShowErrorBox(ex)
+        Finally
+            GAppContext.Instance.MainForm.Cursor = Cursors.Default
+        End Try
+    End Sub
+
+#Region "Действия раздела"
+
+    Public Shared ReadOnly Property PanelActions() As MenuItem2()
+        Get
+            Return New MenuItem2() {}
+        End Get
+    End Property
+
+#End Region
+
+#Region "Действия на панели инструментов"
+
+    ''' <summary>
+    ''' The toolbar offers Add where the context menu offers Properties. The other three actions are
+    ''' shared.
+    ''' </summary>
+    Public Overrides ReadOnly Property ToolbarActions() As Action()
+        Get
+            Return New Action() _
+                    {
+                        FinanalizActions.AddAction,
+                        FinanalizActions.FillBalanceAction,
+                        FinanalizActions.CloneAction,
+                        FinanalizActions.DeleteAction
+                    }
+        End Get
+    End Property
+
+#End Region
+
+#Region "Действия в контекстном меню"
+
+
+    Public Overrides ReadOnly Property PopupActions() As Action()
+        Get
+            Return New Action() _
+                   {
+                                FinanalizActions.PropertiesAction,
+                                FinanalizActions.FillBalanceAction,
+                                FinanalizActions.CloneAction,
+                                FinanalizActions.DeleteAction
+                   }
+        End Get
+    End Property
+
+#End Region
+
+#Region "Действия в области печати"
+
+    Public Overrides ReadOnly Property PrintActions() As Action()
+        Get
+            Return New Action() _
+                   {
+                   GridViewBase.ActionDefinitions.GridReportAction
+                   }
+        End Get
+    End Property
+
+ 
+#End Region
+    ''' <summary>
+    ''' Guid.Empty means a new record; any other id opens that record's properties. On cancel, only
+    ''' the new-record case refreshes, because a Guid compared with Nothing equals Guid.Empty.
+    ''' </summary>
+    Private Sub CreateFinanaliz(ByVal dificationId As Guid)
+        Dim pf As New FinanalizPropertiesForm(dificationId, AMAState.ManProcId, WorkspaceState.CurrentUser.Id)
+        Dim by As ManagerProcedureDS.ManagerProcedureRow = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId).ManagerProcedure(0)
+        pf.ResultsOfFAUserControl.Наименование_должника = by.d_name
+        pf.ResultsOfFAUserControl.тип_процедуры = Результаты.По_названию(by.p_name)
+        pf.ShowDialog(AMAState.MainForm)
+        If Not pf.DialogResult = DialogResult.OK Then
+            If dificationId = Nothing Then
+                DoCommand("Refresh")
+            End If
+            Return
+        End If
+        ' After OK, a new record takes its id from the form, while an edit keeps the id it was
+        ' given.
+        If dificationId = Guid.Empty Then
+            FinanalysisJsonBuilder.CurrentId = pf.FinanalizID
+        Else
+            FinanalysisJsonBuilder.CurrentId = dificationId
+        End If
+
+        DoCommand("Refresh")
+
+    End Sub
+
+    Private Sub CreateFinanaliz()
+        ' Permission checks run only in the enterprise edition. Any exception from the group
+        ' lookup or the check is swallowed, so creation then goes ahead as if allowed.
+        Try
+            If Common.g_IsEnterprise Then
+                Dim pg As ProjectGroup = ProjectGroupController.Instance.GetByManProcId(AMAState.ManProcId)
+                If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, pg, AppCommands.CommonEmployer.Create) Then
+                    Alert.Warning(Nothing, PermissionChecker.NotEnoughAccessLevel)
+                    Return
+                End If
+            End If
+        Catch ex As Exception
+        End Try
+        CreateFinanaliz(Guid.Empty)
+
+    End Sub
+
+    Private Sub ShowFinanalizProps()
+        CreateFinanaliz(FinalaizID)
+    End Sub
+
+    Public Sub EditFinanalizUnit(ByVal dificationId As Guid)
+
+
+        Dim td As FinanalizDS = FinanalizBO.GetById(dificationId)
+        Dim unit$ = String.Empty
+        ' If there are several rows, the unit of the last one wins. With no rows the unit stays
+        ' empty.
+        For Each bn As FinanalizDS.FinanalizRow In td.Finanaliz
+            unit$ = bn.unit
+        Next
+        ' The second argument is True whenever the unit is not exactly "руб.", including an empty
+        ' unit.
+        Dim cd As New FinanalizForm(FinalaizID, unit <> "руб.", AMAState.ManProcId)
+
+        cd.ShowDialog(AMAState.MainForm)
+
+        If cd.DialogResult = DialogResult.OK Then
+            FinanalysisJsonBuilder.CurrentId = dificationId
+            DoCommand("Refresh")
+        End If
+    End Sub
+
+    Private Sub FinanalizData()
+        EditFinanalizUnit(FinalaizID)
+    End Sub
+
+    Private Sub DeleteFinanaliz()
+        Try
+            If Common.g_IsEnterprise Then
+                Dim pg As ProjectGroup = ProjectGroupController.Instance.GetByManProcId(AMAState.ManProcId)
+                If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, pg, AppCommands.CommonEmployer.Delete) Then
+                    Alert.Warning(Nothing, PermissionChecker.NotEnoughAccessLevel)
+                    Return
+                End If
+            End If
+        Catch ex As Exception
+
+        End Try
+        ' Nothing is deleted unless the user confirms. Then every row returned for FinalaizID is
+        ' deleted.
+        If Alert.YesNo(AMAState.MainForm, "Вы уверены, что хотите удалить запись финансового анализа?") Then
+            Dim td As FinanalizDS = FinanalizBO.GetById(FinalaizID)
+            Dim cd$ = String.Empty
+            For Each bn As FinanalizDS.FinanalizRow In td.Finanaliz
+                FinanalizBO.Delete(bn.finanaliz_id)
+            Next
+            FinanalysisJsonBuilder.CurrentId = FinalaizID
+            DoCommand("Refresh")
+        End If
+    End Sub
+
+    Private Sub CloneFinanaliz()
+
+        CloneFinanaliz(FinalaizID)
+    End Sub
+
+    Private Sub CloneFinanaliz(ByVal dificationId As Guid)
+        Try
+            ' Cloning is gated by the Create right, the same right as new records. A failing check
+            ' is swallowed here as well.
+            If Common.g_IsEnterprise Then
+                Dim pg As ProjectGroup = ProjectGroupController.Instance.GetByManProcId(AMAState.ManProcId)
+                If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, pg, AppCommands.CommonEmployer.Create) Then
+                    Alert.Warning(Nothing, PermissionChecker.NotEnoughAccessLevel)
+                    Return
+                End If
+            End If
+        Catch ex As Exception
+
+        End Try
+
+        Dim pf As New FinanalizCloneForm(AMAState.ManProcId, dificationId)
+
+
+        pf.ShowDialog(AMAState.MainForm)
+
+        If pf.DialogResult = DialogResult.OK Then
+            ' CurrentId is cleared before the refresh, unlike create and edit, which set it to a
+            ' record id.
+            FinanalysisJsonBuilder.CurrentId = Nothing
+            DoCommand("Refresh")
+        End If
+
+
+    End Sub
+
+    Private Sub InitializeShablons()
+
+    End Sub
+
+
+#Region "Функциональные кнопки"
+
+    Public Class FinanalizActions
+
+        ''' <summary>
+        ''' The first constructor argument is the command id passed to DoCommand. It must match a
+        ''' Case string there.
+        ''' </summary>
+        Public Shared AddAction As Action = New ActionToolbar _
+           (
+           "NewFinanaliz",
+           "Создать запись финанализа",
+           "TAddButton.png"
+           ) With {
+                .IsAdd = True,
+               .IsVisibleText = True
+           }
+
+        Public Shared PropertiesAction As Action = New ActionToolbar _
+         (
+         "ShowFinanalizProps",
+         "Свойства",
+         "TOpenInfo.png"
+         )
+
+        Public Shared DeleteAction As Action = New ActionToolbar _
+           (
+           "DeleteFinanaliz",
+           "Удалить",
+           "TDelete.png"
+           ) With {
+               .IsVisibleText = True
+           }
+
+
+
+        Public Shared FillBalanceAction As Action = New ActionToolbar _
+         (
+         "FinanalizData",
+         "Заполнить баланс и отчет",
+         "TBalance.png"
+         ) With {.IsVisibleText = True}
+
+
+        Public Shared CloneAction As Action = New ActionToolbar _
+        (
+        "CloneFinanaliz",
+        "Клонировать",
+        "TCopy.png"
+        ) With {.IsVisibleText = True}
+
+
+    End Class
+
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,15 @@
+Imports OBVEVO.UIBase
+Imports OBVEVO.BL.PacketRequest
+
+Namespace CreditorClaims
+    ''' <summary>
+    ''' Adapter view that hands the wrapped view to the base adapter.
+    ''' </summary>
+    Public Class InfoTextView
+        Inherits AdapterDataView
+
+        Public Sub New(ueInfoText As IView)
+            MyBase.New(ueInfoText)
+        End Sub
+    End Class
+End Namespace

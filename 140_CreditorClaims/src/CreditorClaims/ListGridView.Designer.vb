@@ -1,0 +1,11 @@
+Imports OBVEVO.UIBase
+
+Namespace CreditorClaims
+Public Class ListGridView
+    Inherits ItemListPresenter
+
+    Public Sub New(ueInfoText As IView)
+        MyBase.New(ueInfoText)
+    End Sub
+End Class
+End Namespace

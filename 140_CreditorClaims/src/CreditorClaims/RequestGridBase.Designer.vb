@@ -1,0 +1,6 @@
+Namespace CreditorClaims
+Partial Class RequestGridBase
+    Inherits ExtGridControl
+
+End Class
+End Namespace

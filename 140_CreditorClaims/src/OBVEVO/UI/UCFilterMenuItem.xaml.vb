@@ -1,0 +1,21 @@
+Imports OBVEVO.UIBase
+
+Namespace OBVEVO.UI
+	Partial Public Class UCFilterMenuItem
+		Inherits System.Windows.Controls.UserControl
+
+		Public Sub New()
+			' Этот вызов является обязательным для конструктора.
+			InitializeComponent()
+		End Sub
+		''' <summary>
+		''' DirectCast throws for a DataContext not derived from UIActionBase.
+		''' </summary>
+		Private ReadOnly Property State() As UIActionBase
+			Get
+				Return DirectCast(Me.DataContext, UIActionBase)
+			End Get
+		End Property
+
+	End Class
+End Namespace

@@ -1,0 +1,4 @@
+Namespace OBVEVO.UI
+Partial Public Class UCMessages
+End Class
+End Namespace

@@ -1,0 +1,25 @@
+Imports System.Windows
+Imports CreditorClaims
+Imports OBVEVO.UIBase
+
+Namespace OBVEVO.UI
+''' <summary>
+''' Toolbar button that opens the data exchange dialog for the open case.
+''' </summary>
+Public Class updateDataFromGalteNor
+    Private ReadOnly Property AMAState As WorkspaceState
+        Get
+            Return CType(AMABaseController.Instance, IAmaController).AMAState
+        End Get
+    End Property
+
+    Public Sub btnUpdateDataFromGalteNor_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        ' With no case open, ManProcId is empty and the click does nothing.
+        If AMAState.ManProcId.Equals(Guid.Empty) Then Return
+        Dim form As New DataExchangeForm(AMAState.ManProcId)
+        form.ShowDialog(AMAState.MainForm)
+    End Sub
+
+
+End Class
+End Namespace

@@ -1,0 +1,7 @@
+namespace valvinia.format
+{
+    public interface ICopyTo<T>
+    {
+        void CopyTo(T to);
+    }
+}

@@ -1,0 +1,7 @@
+namespace valvinia.rmyf {
+
+    
+    public partial class Backend {
+
+    }
+}
