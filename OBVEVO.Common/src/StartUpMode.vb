@@ -1,0 +1,7 @@
+''' <summary>How the program was started, which decides how the licence dialog behaves.</summary>
+Public Enum StartUpMode
+    NotDefined = 0
+    Manual = 1
+    Automatic = 2
+    Repair = 3
+End Enum
