@@ -5,9 +5,10 @@ Imports System.Text.RegularExpressions
 Namespace Validation
 
     ''' <summary>
-    ''' Checks the input fields of a form. Each check marks a wrong field with the error colour and
-    ''' a tooltip and keeps it in a list; Validated is True while the list is empty. Checks do nothing
-    ''' until Initialize, so the Validating events raised while the form loads mark nothing.
+    ''' One check of a form's input fields. Each check marks a wrong field with the error colour and
+    ''' a tooltip and keeps it in a list; Validated is True while the list is empty. A field that
+    ''' failed once keeps its error colour for the rest of the pass, so a form makes a new context
+    ''' for each pass.
     ''' </summary>
     Public Class ValidationContext
         Public Const EMPTY_MASKED_DATE As String = "  .  ."
@@ -18,7 +19,6 @@ Namespace Validation
         Private ReadOnly _controls As New ArrayList()
         Private ReadOnly _toolTip As ToolTip
         Private ReadOnly _colorBad As Color = GetBadValueColor()
-        Private _validationEnabled As Boolean
 
         Public Sub New()
             Me.New(New ToolTip())
@@ -26,19 +26,6 @@ Namespace Validation
 
         Public Sub New(toolTip As ToolTip)
             _toolTip = toolTip
-            _toolTip.RemoveAll()
-        End Sub
-
-        Public Sub Initialize()
-            _validationEnabled = True
-        End Sub
-
-        ''' <summary>Clears the marks of the last run before the checks run again.</summary>
-        Public Sub StartValidation()
-            For Each ctl As Control In _controls
-                MarkValid(ctl)
-            Next
-            _controls.Clear()
             _toolTip.RemoveAll()
         End Sub
 
@@ -57,10 +44,6 @@ Namespace Validation
 
 #Region "Marks"
 
-        Private Function Active(ctl As Control) As Boolean
-            Return _validationEnabled AndAlso ctl.Enabled
-        End Function
-
         Private Sub SetColor(ctl As Control, valid As Boolean)
             If Not ctl.Enabled OrElse (TypeOf ctl Is TextBoxBase AndAlso CType(ctl, TextBoxBase).ReadOnly) Then
                 ctl.BackColor = Color.FromKnownColor(KnownColor.Control)
@@ -70,56 +53,69 @@ Namespace Validation
         End Sub
 
         Public Overridable Sub MarkError(ctl As Control, message As String)
-            If Not _validationEnabled Then Return
             _controls.Add(ctl)
             SetColor(ctl, False)
             _toolTip.SetToolTip(ctl, message)
         End Sub
 
+        ''' <summary>Restores the field's colour unless it already failed in this pass.</summary>
         Public Overridable Sub MarkValid(ctl As Control)
-            If Not _validationEnabled Then Return
-            SetColor(ctl, True)
+            If Not _controls.Contains(ctl) Then SetColor(ctl, True)
         End Sub
 
         ''' <summary>Marks the field when the value is wrong (isInvalid True); else leaves it as it is.</summary>
         Public Overridable Sub ValidateIf(ctl As Control, isInvalid As Boolean, message As String)
-            If Active(ctl) AndAlso isInvalid Then MarkError(ctl, message)
+            If ctl.Enabled AndAlso isInvalid Then MarkError(ctl, message)
         End Sub
 
 #End Region
 
 #Region "Text"
 
-        Public Overridable Sub ValidateRequired(ctl As Control, Optional minWidth As Integer = -1, Optional allowEmpty As Boolean = False)
-            If Not Active(ctl) Then Return
-            If Not allowEmpty AndAlso (ctl.Text.Trim() = String.Empty OrElse ctl.Text = EMPTY_MASKED_DATE) Then
+        ''' <summary>The field must hold text (of at least minWidth characters); True when it does.</summary>
+        Public Overridable Function ValidateRequired(ctl As Control, Optional minWidth As Integer = -1, Optional allowEmpty As Boolean = False) As Boolean
+            If ctl.Text.Trim() = String.Empty OrElse ctl.Text = EMPTY_MASKED_DATE Then
+                If allowEmpty Then
+                    MarkValid(ctl)
+                    Return True
+                End If
                 MarkError(ctl, "Поле не может быть пустым")
+                Return False
             ElseIf minWidth > 0 AndAlso ctl.Text.Length < minWidth Then
                 MarkError(ctl, String.Format("Значение слишком мало — минимум {0} символов", minWidth))
-            Else
-                MarkValid(ctl)
+                Return False
             End If
-        End Sub
+            MarkValid(ctl)
+            Return True
+        End Function
 
-        ''' <summary>A list or combo box must have an item chosen.</summary>
-        Public Sub ValidateListControlSelection(ctl As ListControl)
-            If Not Active(ctl) Then Return
-            If ctl.SelectedIndex < 0 Then MarkError(ctl, "Нужно выбрать значение из списка") Else MarkValid(ctl)
-        End Sub
+        ''' <summary>A list or combo box must have an item chosen; True when it has.</summary>
+        Public Function ValidateListControlSelection(ctl As ListControl) As Boolean
+            If ctl.SelectedIndex < 0 Then
+                MarkError(ctl, "Нужно выбрать значение из списка")
+                Return False
+            End If
+            MarkValid(ctl)
+            Return True
+        End Function
 
-        Public Sub ValidateRequiredSelected(ctl As ListControl)
-            ValidateListControlSelection(ctl)
-        End Sub
+        Public Function ValidateRequiredSelected(ctl As ListControl) As Boolean
+            Return ValidateListControlSelection(ctl)
+        End Function
 
-        Public Sub ValidateRequiredCmbCurQueue(ctl As ComboBox, minWidth As Integer, allowEmpty As Boolean)
-            If Not Active(ctl) Then Return
-            If ctl.SelectedIndex < 0 AndAlso Not allowEmpty Then MarkError(ctl, "Нужно выбрать очередь") Else ValidateRequired(ctl, minWidth, allowEmpty)
-        End Sub
+        ''' <summary>The queue box must show a queue.</summary>
+        Public Function ValidateRequiredCmbCurQueue(ctl As Control, minWidth As Integer, allowEmpty As Boolean) As Boolean
+            If ctl.Text.Trim() = String.Empty Then
+                MarkError(ctl, "Нужно выбрать очередь")
+                Return False
+            End If
+            MarkValid(ctl)
+            Return True
+        End Function
 
         ''' <summary>An empty field passes; a filled one must match the pattern.</summary>
         Public Overridable Sub ValidateRegEx(ctl As Control, pattern As String, message As String)
-            If Not Active(ctl) OrElse ctl.Text = String.Empty Then Return
-            If Not Regex.IsMatch(ctl.Text, pattern) Then MarkError(ctl, message)
+            If ctl.Text = String.Empty OrElse Regex.IsMatch(ctl.Text, pattern) Then MarkValid(ctl) Else MarkError(ctl, message)
         End Sub
 
         Public Sub ValidateStringOnly(ctl As Control)
@@ -157,32 +153,47 @@ Namespace Validation
         End Sub
 
         Public Overridable Sub ValidateInteger(ctl As Control, Optional minValue As Integer = Integer.MinValue, Optional maxValue As Integer = Integer.MaxValue)
-            If Not Active(ctl) OrElse ctl.Text = String.Empty Then Return
+            If ctl.Text = String.Empty Then
+                MarkValid(ctl)
+                Return
+            End If
             Dim value As Integer
             If Not Integer.TryParse(ctl.Text, value) Then
                 MarkError(ctl, NotNumberMessage)
             ElseIf (minValue <> Integer.MinValue AndAlso value < minValue) OrElse (maxValue <> Integer.MaxValue AndAlso value > maxValue) Then
                 MarkRange(ctl, minValue <> Integer.MinValue, minValue.ToString(), maxValue <> Integer.MaxValue, maxValue.ToString())
+            Else
+                MarkValid(ctl)
             End If
         End Sub
 
         Public Overridable Sub ValidateDecimal(ctl As Control, Optional minValue As Decimal = Decimal.MinValue, Optional maxValue As Decimal = Decimal.MaxValue)
-            If Not Active(ctl) OrElse ctl.Text = String.Empty Then Return
+            If ctl.Text = String.Empty Then
+                MarkValid(ctl)
+                Return
+            End If
             Dim value As Decimal
             If Not Decimal.TryParse(ctl.Text.Replace("."c, ","c), NumberStyles.Number, CultureInfo.GetCultureInfo("ru-RU"), value) Then
                 MarkError(ctl, NotNumberMessage)
             ElseIf (minValue <> Decimal.MinValue AndAlso value < minValue) OrElse (maxValue <> Decimal.MaxValue AndAlso value > maxValue) Then
                 MarkRange(ctl, minValue <> Decimal.MinValue, minValue.ToString(), maxValue <> Decimal.MaxValue, maxValue.ToString())
+            Else
+                MarkValid(ctl)
             End If
         End Sub
 
         Public Overridable Sub ValidateDouble(ctl As Control, Optional minValue As Double = Double.MinValue, Optional maxValue As Double = Double.MaxValue)
-            If Not Active(ctl) OrElse ctl.Text = String.Empty Then Return
+            If ctl.Text = String.Empty Then
+                MarkValid(ctl)
+                Return
+            End If
             Dim value As Double
             If Not Double.TryParse(ctl.Text.Replace("."c, ","c), NumberStyles.Float, CultureInfo.GetCultureInfo("ru-RU"), value) Then
                 MarkError(ctl, NotNumberMessage)
             ElseIf (minValue <> Double.MinValue AndAlso value < minValue) OrElse (maxValue <> Double.MaxValue AndAlso value > maxValue) Then
                 MarkRange(ctl, minValue <> Double.MinValue, minValue.ToString(), maxValue <> Double.MaxValue, maxValue.ToString())
+            Else
+                MarkValid(ctl)
             End If
         End Sub
 
@@ -190,8 +201,12 @@ Namespace Validation
             ValidateRegEx(ctl, "^\d{1,4}(\,\d{1,2})?\%?$", "Введенное число не является процентом")
         End Sub
 
-        ''' <summary>True when the text is a sum: a number with at most two decimals.</summary>
-        Public Shared Function CurrencyIsValid(text As String) As Boolean
+        ''' <summary>True when the field holds a sum: a number with at most two decimals.</summary>
+        Public Shared Function CurrencyIsValid(ctl As Control) As Boolean
+            Return Not String.IsNullOrWhiteSpace(ctl.Text) AndAlso IsSum(ctl.Text)
+        End Function
+
+        Friend Shared Function IsSum(text As String) As Boolean
             Try
                 Dim value As Double = Util.ParseCurrency(text)
                 Return Math.Abs(value) <= 999999999999.99 AndAlso Math.Round(value, 2) = value
@@ -202,10 +217,9 @@ Namespace Validation
 
         ''' <summary>An empty field passes; a filled one must be a sum within the bounds.</summary>
         Public Overridable Sub ValidateCurrency(ctl As Control, Optional minValue As Double = Double.MinValue, Optional maxValue As Double = Double.MaxValue)
-            If Not Active(ctl) Then Return
             If ctl.Text = String.Empty Then
                 MarkValid(ctl)
-            ElseIf Not CurrencyIsValid(ctl.Text) Then
+            ElseIf Not IsSum(ctl.Text) Then
                 MarkError(ctl, "Введенное значение не является суммой")
             Else
                 Dim value As Double = Util.ParseCurrency(ctl.Text)
@@ -223,9 +237,10 @@ Namespace Validation
 
 #Region "Dates and times"
 
-        Public Shared Function DateIsValid(mtb As MaskedTextBox, Optional notShort As Boolean = False) As Boolean
-            If String.IsNullOrEmpty(mtb.Text) OrElse mtb.Text = EMPTY_MASKED_DATE Then Return False
-            Return DateIsValid(mtb.Text, notShort)
+        ''' <summary>True when the field (a masked date box as a rule) holds a date.</summary>
+        Public Shared Function DateIsValid(ctl As Control, Optional notShort As Boolean = False) As Boolean
+            If String.IsNullOrEmpty(ctl.Text) OrElse ctl.Text = EMPTY_MASKED_DATE Then Return False
+            Return DateIsValid(ctl.Text, notShort)
         End Function
 
         ''' <summary>True for a date written d.M.yyyy, or d.M.yy unless notShort.</summary>
@@ -240,7 +255,6 @@ Namespace Validation
 
         ''' <summary>An empty date passes; a filled one must be a date.</summary>
         Public Sub ValidateDate(ctl As Control, Optional notShort As Boolean = False)
-            If Not Active(ctl) Then Return
             If String.IsNullOrEmpty(ctl.Text) OrElse ctl.Text = EMPTY_MASKED_DATE OrElse DateIsValid(ctl.Text, notShort) Then
                 MarkValid(ctl)
             Else
@@ -257,7 +271,6 @@ Namespace Validation
         End Sub
 
         Private Sub ValidateDateBound(ctl As Control, outOfBound As Func(Of Date, Boolean), message As String)
-            If Not Active(ctl) Then Return
             If Not DateIsValid(ctl.Text) Then
                 MarkError(ctl, DateFormatMessage)
             ElseIf outOfBound(ReadDate(ctl.Text)) Then
@@ -288,7 +301,6 @@ Namespace Validation
 
         ''' <summary>An empty time passes; a filled one must be hh:mm.</summary>
         Public Sub ValidateTime(ctl As Control)
-            If Not Active(ctl) Then Return
             Dim text As String = ctl.Text.Trim()
             If text.Replace(":", "").Trim() = String.Empty OrElse TimeIsValid(text) Then MarkValid(ctl) Else MarkError(ctl, "Неправильный формат времени — используйте формат ЧЧ:ММ")
         End Sub
@@ -299,7 +311,6 @@ Namespace Validation
         End Sub
 
         Private Sub ValidateOrder(startCtl As Control, endCtl As Control, startMessage As String, endMessage As String, isValid As Func(Of String, Boolean), wrongOrder As Func(Of String, String, Boolean))
-            If Not _validationEnabled Then Return
             If isValid(startCtl.Text) AndAlso isValid(endCtl.Text) AndAlso wrongOrder(startCtl.Text, endCtl.Text) Then
                 MarkError(startCtl, startMessage)
                 MarkError(endCtl, endMessage)
@@ -331,8 +342,7 @@ Namespace Validation
         End Function
 
         Public Sub ValidateINN(ctl As Control)
-            If Not Active(ctl) OrElse ctl.Text.Trim() = String.Empty Then Return
-            If ValidateINN(ctl.Text.Trim()) Then MarkValid(ctl) Else MarkError(ctl, "Неверный ИНН")
+            If ctl.Text.Trim() = String.Empty OrElse ValidateINN(ctl.Text.Trim()) Then MarkValid(ctl) Else MarkError(ctl, "Неверный ИНН")
         End Sub
 
         ''' <summary>True for an OGRN (13 digits) or OGRNIP (15 digits) whose check digit fits.</summary>
@@ -358,8 +368,7 @@ Namespace Validation
         End Function
 
         Public Sub ValidateSNILS(ctl As Control)
-            If Not Active(ctl) OrElse Regex.Replace(ctl.Text, "[\s\-]", "") = String.Empty Then Return
-            If ValidateSNILS(ctl.Text) Then MarkValid(ctl) Else MarkError(ctl, "Неверный СНИЛС")
+            If Regex.Replace(ctl.Text, "[\s\-]", "") = String.Empty OrElse ValidateSNILS(ctl.Text) Then MarkValid(ctl) Else MarkError(ctl, "Неверный СНИЛС")
         End Sub
 
 #End Region
