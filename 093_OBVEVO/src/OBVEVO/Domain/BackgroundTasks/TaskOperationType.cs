@@ -18,6 +18,11 @@ namespace OBVEVO.Domain.BackgroundTasks
         /// Values are implicit, so this is 2; putting a new member in front of it would change the
         /// stored value.
         /// </summary>
-        SendingReportToCreditorsViaEmail
+        SendingReportToCreditorsViaEmail,
+
+        /// <summary>
+        /// The second report-generation type: its JSON is a GenerationReportAU too (see AllTasksInfo).
+        /// </summary>
+        GenerationReportAUV2
     }
 }

@@ -25,11 +25,11 @@ namespace OBVEVO.Domain.FA
         /// <summary>
         /// Amounts use the manual decimal converter, and null stays distinct from zero.
         /// </summary>
-        [JsonConverter(typeof(ManualNullableDecimalFormatConverter))]
+        [JsonConverter(typeof(Decimal24Converter))]
         [JsonProperty("bookValueProperty")]
         public decimal? BookValueProperty { get; set; }
 
-        [JsonConverter(typeof(ManualNullableDecimalFormatConverter))]
+        [JsonConverter(typeof(Decimal24Converter))]
         [JsonProperty("marketValueProperty")]
         public decimal? MarketValueProperty { get; set; }
 

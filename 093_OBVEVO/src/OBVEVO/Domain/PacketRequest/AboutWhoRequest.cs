@@ -1,4 +1,3 @@
-using OBVEVO.Domain.Customers.Owners;
 
 namespace OBVEVO.Domain.PacketRequest
 {

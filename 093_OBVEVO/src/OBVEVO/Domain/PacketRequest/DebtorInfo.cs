@@ -2,7 +2,6 @@ using System;
 using Newtonsoft.Json;
 using OBVEVO.Domain.Address;
 using OBVEVO.Domain.Declension;
-using OBVEVO.Domain.DomainCommon;
 using OBVEVO.Domain.PassportDocument;
 
 namespace OBVEVO.Domain.PacketRequest {

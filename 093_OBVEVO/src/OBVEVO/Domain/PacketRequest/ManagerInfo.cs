@@ -1,7 +1,6 @@
 using System;
 using Newtonsoft.Json;
 using OBVEVO.Domain.Address;
-using OBVEVO.Domain.DomainCommon;
 
 namespace OBVEVO.Domain.PacketRequest {
 	/// <summary>

@@ -2,7 +2,6 @@ namespace OBVEVO.Domain.PassportDocument
 {
 	using Newtonsoft.Json;
 	using OBVEVO.Domain.Converters.JsonConverters;
-	using OBVEVO.Domain.Customers.Owners;
 	using System;
 
 	/// <summary>

@@ -1,18 +1,7 @@
 using Microsoft.Win32;
 using Newtonsoft.Json;
-using OBVEVO.Domain.Common;
-using OBVEVO.Domain.Common.ObjectDescription;
 using OBVEVO.Domain.Debtor;
-using OBVEVO.Domain.EventDelivery;
-using OBVEVO.Domain.EventViewer;
-using OBVEVO.Domain.LegacyInstances;
 using OBVEVO.Domain.ManagerProcedure;
-using OBVEVO.Domain.ManagerProcedure.Preliquidation;
-using OBVEVO.Domain.ManagerProcedure.RealizationCategory;
-using OBVEVO.Domain.ManagerProcedure.RepairProcedure;
-using OBVEVO.Domain.ProcMessage;
-using OBVEVO.Domain.Settings;
-using OBVEVO.Domain.Speciality;
 using System.ComponentModel;
 
 namespace OBVEVO.Domain.Procedures

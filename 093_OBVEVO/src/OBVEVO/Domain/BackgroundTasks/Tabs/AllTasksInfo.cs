@@ -80,8 +80,8 @@ namespace OBVEVO.Domain.BackgroundTasks.Tabs
             // reports 0.
             switch (TaskOperationType)
             {
-                case TaskOperationType.GenerationReportActs_OP:
-                case TaskOperationType.GenerationReportActs_AU:
+                case TaskOperationType.GenerationReportAU:
+                case TaskOperationType.GenerationReportAUV2:
                     return GetProgressPercentReportOps();
                 default:
                     return 0;
@@ -132,8 +132,8 @@ namespace OBVEVO.Domain.BackgroundTasks.Tabs
         {
             switch (TaskOperationType)
             {
-                case TaskOperationType.GenerationReportActs_OP:
-                case TaskOperationType.GenerationReportActs_AU:
+                case TaskOperationType.GenerationReportAU:
+                case TaskOperationType.GenerationReportAUV2:
                     return GetTaskPlannedCompletionReportsOps();
                 default:
                     return null;

@@ -1,4 +1,3 @@
-using OBVEVO.Domain.CreditorMeetings.Enumerations;
 using System;
 
 namespace OBVEVO.Domain.CreditorMeetings.Agenda {

@@ -1,6 +1,5 @@
 using Newtonsoft.Json;
 using OBVEVO.Domain.CreditorMeetings.Converters;
-using OBVEVO.Domain.CreditorMeetings.Enumerations;
 
 namespace OBVEVO.Domain.CreditorMeetings.Agenda {
 	/// <summary>

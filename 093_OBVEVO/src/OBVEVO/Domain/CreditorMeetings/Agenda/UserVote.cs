@@ -1,4 +1,3 @@
-using OBVEVO.Domain.CreditorMeetings.Enumerations;
 using System;
 using Newtonsoft.Json;
 

@@ -1,4 +1,3 @@
-using OBVEVO.Domain.DTO;
 using System;
 
 namespace OBVEVO.Domain.MassReport.CreditorSent

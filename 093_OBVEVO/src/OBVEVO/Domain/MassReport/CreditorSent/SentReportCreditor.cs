@@ -1,5 +1,4 @@
 using Newtonsoft.Json;
-using OBVEVO.Domain.DTO;
 using OBVEVO.Domain.MassReport.PacketReport;
 using System;
 

@@ -1,5 +1,4 @@
 using Newtonsoft.Json;
-using OBVEVO.Domain.Report.Receipt;
 using System;
 
 namespace OBVEVO.Domain.MassReport.PacketReport

@@ -3,7 +3,6 @@ namespace OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization
 
 
 	using Newtonsoft.Json;
-	using OBVEVO.Domain.Extentions;
 	using OBVEVO.Domain.PersonalProperty.PropertyItemInterface;
 	using System.Text;
 

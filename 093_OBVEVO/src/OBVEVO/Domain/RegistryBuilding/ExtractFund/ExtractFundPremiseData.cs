@@ -1,6 +1,4 @@
 using Newtonsoft.Json;
-using OBVEVO.Domain.EstateInfo;
-using OBVEVO.Domain.RegistryBuilding.LegalPersonEstate;
 using OBVEVO.Domain.RegistryBuilding.Premise;
 
 namespace OBVEVO.Domain.RegistryBuilding.ExtractFund

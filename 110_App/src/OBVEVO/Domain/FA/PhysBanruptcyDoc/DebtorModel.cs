@@ -225,11 +225,11 @@ namespace OBVEVO.Domain.FA.PhysBanruptcyDoc
         /// <summary>
         /// Супруги
         /// </summary>
-        public IList<Spouse> Spouses { get; set; }
+        public IList<DebtorFamily.Spouse.Spouse> Spouses { get; set; }
         /// <summary>
         /// Иждивенцы
         /// </summary>
-        public IList<Dependent> Dependents { get; set; }
+        public IList<DebtorFamily.Dependent.Dependent> Dependents { get; set; }
         /// <summary>
         /// Расширение FA
         /// </summary>
