@@ -75,10 +75,9 @@ namespace Microsoft.Office.Interop.Word
         void InsertBreak([Optional] ref object Type);
     }
     [ComImport, Guid("eb2f4b6b-f2c4-bb5c-f407-0e546c6ccd3e")]
-    public interface Words
+    public interface Words : System.Collections.IEnumerable
     {
         int Count { get; }
-        System.Collections.IEnumerator GetEnumerator();
     }
     [ComImport, Guid("75c214a2-c951-c269-9c00-7138d3d56819")]
     public interface Field
@@ -93,12 +92,11 @@ namespace Microsoft.Office.Interop.Word
         bool Update();
     }
     [ComImport, Guid("8083c33a-67fd-320e-2e90-78c717af2ac6")]
-    public interface Fields
+    public interface Fields : System.Collections.IEnumerable
     {
         int Count { get; }
         Field Item(int Index);
         Field Add(Range Range, [Optional] ref object Type, [Optional] ref object Text, [Optional] ref object PreserveFormatting);
-        System.Collections.IEnumerator GetEnumerator();
     }
     [ComImport, Guid("353c3210-ff9c-1b8a-1d4f-34265be2cfbb")]
     public interface Bookmark
@@ -109,7 +107,7 @@ namespace Microsoft.Office.Interop.Word
         void Delete();
     }
     [ComImport, Guid("917f91f6-bada-3dbb-5243-9a39decc369d")]
-    public interface Bookmarks
+    public interface Bookmarks : System.Collections.IEnumerable
     {
         int Count { get; }
         WdBookmarkSortBy DefaultSorting { get; set; }
@@ -117,7 +115,6 @@ namespace Microsoft.Office.Interop.Word
         Bookmark Item(ref object Index);
         bool Exists(string Name);
         Bookmark Add(string Name, [Optional] ref object Range);
-        System.Collections.IEnumerator GetEnumerator();
     }
     [ComImport, Guid("b89e6122-7de0-d7c6-dc13-66a664f60603")]
     public interface Table
@@ -133,12 +130,11 @@ namespace Microsoft.Office.Interop.Word
         void Delete();
     }
     [ComImport, Guid("f194bdcb-7c79-b182-c4fc-07fafe50cdb2")]
-    public interface Tables
+    public interface Tables : System.Collections.IEnumerable
     {
         int Count { get; }
         Table Item(int Index);
         Table Add(Range Range, int NumRows, int NumColumns, [Optional] ref object DefaultTableBehavior, [Optional] ref object AutoFitBehavior);
-        System.Collections.IEnumerator GetEnumerator();
     }
     [ComImport, Guid("fce5d7dc-3d40-14b6-22e2-4fc53ef17c88")]
     public interface Row
@@ -149,12 +145,11 @@ namespace Microsoft.Office.Interop.Word
         void Delete();
     }
     [ComImport, Guid("6cdefd24-c277-d3ac-c421-d578c36d9309")]
-    public interface Rows
+    public interface Rows : System.Collections.IEnumerable
     {
         int Count { get; }
         Row Item(int Index);
         Row Add([Optional] ref object BeforeRow);
-        System.Collections.IEnumerator GetEnumerator();
     }
     [ComImport, Guid("4c06eba6-1765-0e9c-1b09-2eac0368a233")]
     public interface Columns
@@ -175,11 +170,10 @@ namespace Microsoft.Office.Interop.Word
         void Merge(Cell MergeTo);
     }
     [ComImport, Guid("7b752b65-8ea7-e76c-2d00-d9ee480753ae")]
-    public interface Cells
+    public interface Cells : System.Collections.IEnumerable
     {
         int Count { get; }
         Cell Item(int Index);
-        System.Collections.IEnumerator GetEnumerator();
     }
     [ComImport, Guid("f47fd0de-2aa4-5ed0-30ff-66ab10282e6b")]
     public interface Borders
