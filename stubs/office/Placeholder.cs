@@ -1,1 +1,0 @@
-namespace Microsoft.Office.Core { internal class Placeholder {} }
