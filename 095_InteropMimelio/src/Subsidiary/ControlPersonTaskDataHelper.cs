@@ -82,7 +82,7 @@ namespace Interop.Mimelio.Subsidiary
         /// <returns>Значение, определяющее, находится ли задача в очереди, выполняется или только что создана.</returns>
         public bool IsTaskInWork(ControlPersonTaskData taskData)
         {
-            return taskData.StatusId == ControlPersonTaskStatuses.None
+            return taskData.StatusId == ControlPersonTaskStatuses.Create
                 || taskData.StatusId == ControlPersonTaskStatuses.Wait
                 || taskData.StatusId == ControlPersonTaskStatuses.Work;
         }

@@ -81,6 +81,12 @@ namespace Interop.Mimelio.Subsidiary.Model
         public string WorkPositionChangeLog { get; set; }
 
         /// <summary>
+        /// Физическое лицо (нет ОГРН) и дата начала контроля, как их заполняет ControlPersonConverter
+        /// </summary>
+        public bool IsPhysical { get; set; }
+        public DateTime StartControlDate { get; set; }
+
+        /// <summary>
         /// Parses one of the Str date properties exactly as yyyy-MM-ddTHH:mm:ss in the invariant
         /// culture, for example "2020-05-01T13:45:00". Returns null for null or empty input, and
         /// for any other layout such as fractional seconds or a zone suffix, instead of throwing.
