@@ -1,4 +1,4 @@
-namespace valvinia.mod.alravio
+namespace valvinia.mod
 {
     /// <summary>
     /// Страница, в которую можно перейти из браузера с вызовом процедуры

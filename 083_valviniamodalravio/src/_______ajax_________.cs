@@ -1,4 +1,4 @@
-namespace valvinia.mod.alravio
+namespace valvinia.mod
 {
     public interface IМетоды_ajax_страницы
     {

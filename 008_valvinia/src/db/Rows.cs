@@ -5,7 +5,7 @@ namespace valvinia.db
     /// <summary>
     /// A result set of ExpandoObject rows, one per record.
     /// </summary>
-    public class Rows : List<object>
+    public class Rows : List<dynamic>
     {
     }
 }

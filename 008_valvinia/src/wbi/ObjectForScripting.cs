@@ -172,14 +172,14 @@ namespace valvinia.wbi
             // The url must contain exactly one '?', e.g. "list.html?action=get" gives file
             // "list.html"; no '?' or several fail as bad requests.
             string[] url_arg = task.url.Split('?');
-            if (2 != url_arg.Length) throw new valvinia.ForScripting.BadRequestException("too many ? in url");
+            if (2 != url_arg.Length) throw new valvinia.wbi.ajax.BadRequestException("too many ? in url");
 
             string file = url_arg[0];
             Dictionary<string, string> arguments = ParseUrlArguments(url_arg[1]);
 
             string action;
             // Every request must name its action in the query string.
-            if (!arguments.TryGetValue("action", out action)) throw new valvinia.ForScripting.BadRequestException("skipped argument action in url");
+            if (!arguments.TryGetValue("action", out action)) throw new valvinia.wbi.ajax.BadRequestException("skipped argument action in url");
 
             dynamic result_obj = ExecuteAction(file, action, arguments, task.data);
 
@@ -240,7 +240,7 @@ namespace valvinia.wbi
                 {
                     responseText = ExecuteAjaxTask(task_to_execute);
                 }
-                catch (valvinia.ForScripting.BadAjaxStatusException ex)
+                catch (valvinia.wbi.ajax.BadStatusException ex)
                 {
                     log.Error("catched bad ajax status exception on ExecuteAjaxTask", ex);
                     status = ex.status;

@@ -7,7 +7,7 @@ using System.Web;
 using System.Web.Script.Serialization;
 
 using valvinia.wbi.ajax;
-using valvinia.wbi.ajax.task;
+using static valvinia.wbi.ajax.task;
 
 namespace valvinia.wbi {
 

@@ -118,13 +118,13 @@ namespace valvinia.mod
         private static seed[] m_Seeds = new seed[]
         {
             new seed{name = "rmyf", class_name = "valvinia.mod.rmyf.Module"},
-            new seed{name = "retp", class_name = "valvinia.mod.retp.Module"},
-            new seed{name = "resk", class_name = "valvinia.mod.resk.Module"},
+            new seed{name = "retp", class_name = "valvinia.mod.alravio.Module"},
+            new seed{name = "resk", class_name = "valvinia.mod.welrinix.Module"},
             new seed{name = "evrono", class_name = "valvinia.mod.evrono.Module"},
-            new seed{name = "rsks", class_name = "valvinia.mod.rsks.Module"},
+            new seed{name = "rsks", class_name = "valvinia.mod.soldebex.Module"},
             new seed{name = "rpss", class_name = "valvinia.mod.rpss.Module"},
-            new seed("rsem"),
-            new seed{name = "rosa", class_name = "valvinia.mod.rosa.Module"}
+            new seed{name = "rsem", class_name = "valvinia.mod.garralix.Module"},
+            new seed{name = "rosa", class_name = "valvinia.mod.obledor.Module"}
         };
 
 

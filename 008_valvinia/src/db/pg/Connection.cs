@@ -37,7 +37,7 @@ namespace valvinia.db.pg
                     if (Port != null)
                         connstr.Port = (int)Port;
                     connstr.Database = Database;
-                    connstr.UserName = Username;
+                    connstr.Username = Username;
                     connstr.Password = Password;
                     m_connection_string = connstr.ToString();
                 }

@@ -26,7 +26,7 @@ namespace valvinia.mod.welrinix {
 		private object InvokeWelrinixMethod(string connection_string, Func<IModule, object> welrinixFunction) {
 			// A fresh module and connection are created for every call and disposed before it
 			// returns, so nothing carries over between calls.
-			using (var d = new Modules.disposable("welrinix"))
+			using (var d = new Modules.disposable("resk"))
 			using (IConnection connection = Connection.Create(_connectionString)) {
 				var serializator = new Tested_over_gartaro_db(connection, _documentGenerator, _addressProvider, _functionMarker);
 				var welrinix = (IModule)d.module;
