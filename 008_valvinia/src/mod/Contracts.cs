@@ -120,6 +120,12 @@ namespace valvinia.mod
         IАУ IПроцедура.АУ => АУ;
         IДолжник IПроцедура.должник => должник;
     }
+
+    /// <summary>The procedure as a page sends it back in JSON.</summary>
+    [Serializable]
+    public class Deserializable_Процедура : Процедура
+    {
+    }
 }
 
 namespace valvinia.mod.bind_gartaro

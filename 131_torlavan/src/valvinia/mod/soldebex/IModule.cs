@@ -13,7 +13,7 @@ namespace valvinia.mod.soldebex
         /// The only member with a setter, so the host can assign or replace the link after
         /// construction.
         /// </summary>
-        IМетоды связь_с_LORDATEC
+        bind_gartaro.IМетоды связь_с_LORDATEC
         {
             get;
             set;

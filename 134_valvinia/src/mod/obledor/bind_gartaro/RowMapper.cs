@@ -34,7 +34,7 @@ namespace valvinia.mod.obledor.bind_gartaro
 
                 РеквизитыАУ = new РеквизитыАУ
                 {
-                    gartaro_id = GetStringValue(row.manager_id),
+                    ama_id = GetStringValue(row.manager_id),
                     Фамилия = GetStringValue(row.m_lastname),
                     Имя = GetStringValue(row.m_firstname),
                     Отчество = GetStringValue(row.m_middlename),
@@ -58,7 +58,7 @@ namespace valvinia.mod.obledor.bind_gartaro
                 },
                 РеквизитыДолжника = new РеквизитыДолжника
                 {
-                    gartaro_id = GetStringValue(row.deptor_id),
+                    ama_id = GetStringValue(row.deptor_id),
                     Фамилия = GetStringValue(row.last_name, row.fullname),
                     Имя = GetStringValue(row.first_name),
                     Отчество = GetStringValue(row.middle_name),

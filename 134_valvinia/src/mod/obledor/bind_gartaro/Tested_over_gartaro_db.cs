@@ -644,7 +644,7 @@ namespace valvinia.mod.obledor.bind_gartaro
             }
 
             var value = new РеквизитыАУ();
-            value.gartaro_id = RowMapper.GetStringValue(row.manager_id);
+            value.ama_id = RowMapper.GetStringValue(row.manager_id);
             value.Фамилия = RowMapper.GetStringValue(row.lastname);
             value.Имя = RowMapper.GetStringValue(row.firstname);
             value.Отчество = RowMapper.GetStringValue(row.middlename);

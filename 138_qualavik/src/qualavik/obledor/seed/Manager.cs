@@ -9,7 +9,7 @@ namespace qualavik.obledor.seed
         /// Key of the administrator in the host software; the methods that take managerId expect
         /// this value.
         /// </summary>
-        public string gartaro_id { get; set; }
+        public string ama_id { get; set; }
         public string Фамилия { get; set; }
         public string Имя { get; set; }
         public string Отчество { get; set; }

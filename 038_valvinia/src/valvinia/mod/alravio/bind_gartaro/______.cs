@@ -39,8 +39,8 @@ namespace valvinia.mod.alravio.bind_gartaro
             // constructor, then a database lookup by the debtor and manager tax numbers. Throws
             // when none of these yields an id.
             if (lot?.процедура != null
-                && !string.IsNullOrWhiteSpace(lot.процедура.gartaro_id)
-                && Guid.TryParse(lot.процедура.gartaro_id, out var parsedManProcId))
+                && !string.IsNullOrWhiteSpace(lot.процедура.ama_id)
+                && Guid.TryParse(lot.процедура.ama_id, out var parsedManProcId))
                 return parsedManProcId;
 
             if (_currentManProcId != Guid.Empty)
