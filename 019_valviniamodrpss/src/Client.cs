@@ -8,7 +8,6 @@ using System.Web.Script.Serialization;
 using System.IO;
 using System.Globalization;
 using System.Collections.Generic;
-using amod.rpss.seed;
 using System.Xml.XPath;
 
 namespace valvinia.mod.rpss

@@ -1,6 +1,5 @@
 using System;
 using log4net;
-using amod.rpss.seed;
 
 namespace valvinia.mod.rpss
 {

@@ -19,10 +19,10 @@ namespace valvinia.mod.welrinix {
 		
 		static log4net.ILog log = log4net.LogManager.GetLogger(typeof(Backend));
 		
-		bind_ama.IМетоды m_external_methods;
+		bind_gartaro.IМетоды m_external_methods;
 		public Backend() {
 		}
-		public Backend(bind_ama.IМетоды external_methods) {
+		public Backend(bind_gartaro.IМетоды external_methods) {
 			m_external_methods = external_methods;
 		}
 

@@ -34,9 +34,9 @@ namespace valvinia.mod.welrinix {
 			}
 		}
 
-		bind_ama.IМетоды m_external_methods;
+		bind_gartaro.IМетоды m_external_methods;
 		valvinia.wbi.ajax.task.Execute Execute_ajax_action;
-		public valvinia.mod.welrinix.bind_ama.IМетоды связь_с_LORDATEC {
+		public valvinia.mod.welrinix.bind_gartaro.IМетоды связь_с_LORDATEC {
 			get => m_external_methods;
 			set {
 				log.Debug("установка связи с LORDATEC {");

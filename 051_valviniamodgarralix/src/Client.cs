@@ -3,6 +3,7 @@ using System.Text;
 using System.Web.Script.Serialization;
 using System.Net;
 using valvinia;
+using valvinia.mod.rsem;
 
 namespace valvinia.mod.garralix
 {

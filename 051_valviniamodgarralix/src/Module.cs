@@ -1,5 +1,6 @@
 using System;
 using valvinia;
+using valvinia.mod.rsem;
 
 namespace valvinia.mod.garralix
 {
@@ -7,7 +8,7 @@ namespace valvinia.mod.garralix
 	/// Плагин. 
 	/// Вызывает методы GARRALIX
 	/// </summary>
-	public class Module : valvinia.mod.Module, IModule, IEmailer
+	public class Module : valvinia.mod.Module, rsem.IModule, IEmailer
 	{
 		private static log4net.ILog log;
 		static Module()

@@ -1,6 +1,6 @@
 using valvinia.wbi;
 using valvinia.wbi.ajax;
-using valvinia.mod.soldebex.bind_ama;
+using valvinia.mod.soldebex.bind_gartaro;
 using System;
 using torlavan.models;
 

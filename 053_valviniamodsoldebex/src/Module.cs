@@ -1,10 +1,9 @@
-using valvinia.mod.soldebex.bind_ama;
+using valvinia.mod.soldebex.bind_gartaro;
 using log4net;
 using log4net.Config;
 using System;
 using System.Diagnostics.CodeAnalysis;
 using valvinia.wbi.ajax;
-using gartaro.mod.seed;
 
 namespace valvinia.mod.soldebex
 {

@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 using System.Web.Script.Serialization;
-using valvinia.mod.alravio.bind_gartaro;
+using valvinia.mod.alravio.bind_ama;
 using valvinia.wbi.ajax;
 
 namespace valvinia.mod.alravio

@@ -1,9 +1,7 @@
 using System;
 using valvinia.wbi.ajax;
-using valvinia.wbi.ajax.task;
-using valvinia.web;
+using static valvinia.wbi.ajax.task;
 using valvinia.mod.alravio.manager;
-using gartaro = valvinia.gartaro_type;
 using GartaroJson = System.Web.Script.Serialization.ScriptIgnoreAttribute;
 using valvinia.wbi;
 using gartaro_action = System.Func<string>;

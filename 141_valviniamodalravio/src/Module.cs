@@ -1,6 +1,5 @@
 using System;
 using valvinia.mod.alravio.manager;
-using gartaro = valvinia.gartaro_type;
 using GartaroJson = System.Web.Script.Serialization.ScriptIgnoreAttribute;
 using valvinia.wbi.ajax;
 using Magic = System.Web.Script.Serialization.ScriptIgnoreAttribute;
@@ -39,7 +38,7 @@ namespace valvinia.mod.alravio
         /// Setting this rebuilds the ajax dispatcher; assigning null leaves Execute_ajax_action
         /// null, so later ajax calls fail until a new value is set.
         /// </summary>
-        public valvinia.mod.alravio.bind_gartaro.IМетоды связь_с_LORDATEC
+        public valvinia.mod.alravio.bind_ama.IМетоды связь_с_LORDATEC
         {
             get { return m_external_methods; }
             set
@@ -60,7 +59,7 @@ namespace valvinia.mod.alravio
                 log.Debug("установка связи с LORDATEC }");
             }
         }
-        valvinia.mod.alravio.bind_gartaro.IМетоды m_external_methods;
+        valvinia.mod.alravio.bind_ama.IМетоды m_external_methods;
 
         public object browser_external_ajax(string http_method, string url, object post_data)
         {
