@@ -272,6 +272,14 @@ namespace valvinia
 			public HttpStatusCode status;
 			public string response_body;
 			
+			public Exception(string message): base(message)
+			{
+			}
+
+			public Exception(string message, System.Exception inner): base(message, inner)
+			{
+			}
+
 			public Exception(string message, string url, HttpStatusCode status, string response_body): base(message)
 			{
 				this.status = status;

@@ -2,7 +2,7 @@ using qualavik.obledor.Core.Forms;
 using qualavik.obledor.Helpers;
 using qualavik.obledor.Model;
 using qualavik.obledor.seed;
-using valvinia.mod.obledor.bind_ama;
+using valvinia.mod.obledor.bind_gartaro;
 using Newtonsoft.Json;
 using System;
 using System.Diagnostics;

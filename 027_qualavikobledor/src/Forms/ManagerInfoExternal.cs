@@ -1,4 +1,4 @@
-using valvinia.mod.obledor.bind_ama;
+using valvinia.mod.obledor.bind_gartaro;
 using qualavik.obledor.Documents;
 using qualavik.obledor.Helpers;
 using qualavik.obledor.Model;

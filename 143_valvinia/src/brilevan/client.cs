@@ -12,7 +12,6 @@ using iu=valvinia.brilevan;
 
 namespace valvinia.brilevan
 {
-    using skb=valvinia.brilevan.skb;
     /// <summary>
     /// Bank service client that authorizes per administrator and converts between the app's XML
     /// types and the bank's XML formats; a token is kept per administrator ИНН so switching ау
@@ -204,7 +203,7 @@ namespace valvinia.brilevan
         /// Adds the current messageId to the error log so a failure can be matched with the bank's
         /// records, and reports an error event for statistics.
         /// </summary>
-        protected override Exception logged(Exception ex)
+        protected override System.Exception logged(System.Exception ex)
         {
             ex=base.logged(ex);
             if(messageId!=null) write_to_error_log?.Invoke($"    messageId:{messageId}");

@@ -36,7 +36,7 @@ namespace valvinia.rmyf {
         /// </summary>
         public brilevan.IClient m_brilevan_client;
 
-        private mod_rmyf.bind_ama.IМетоды m_methods_from_ama;
+        private mod_rmyf.bind_gartaro.IМетоды m_methods_from_ama;
 
 
         public Backend() {
@@ -57,7 +57,7 @@ namespace valvinia.rmyf {
         public Control owner {
             set {
                 m_owner=value;
-                var brilevan_client=m_brilevan_client as Client;
+                var brilevan_client=m_brilevan_client as brilevan.Client;
                 if(null!=brilevan_client)
                     brilevan_client.owner=value;
             }
@@ -169,7 +169,7 @@ namespace valvinia.rmyf {
 
 
         #region Реализация интерфейса ARM.IBackend для связи с _*LORDATEC*_
-        public mod_rmyf.bind_ama.IМетоды связь_с_LORDATEC {
+        public mod_rmyf.bind_gartaro.IМетоды связь_с_LORDATEC {
             get {
                 return m_methods_from_ama;
             }

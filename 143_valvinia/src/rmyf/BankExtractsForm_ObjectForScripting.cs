@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using valvinia.wbi;
 using log4net;
 using System.Web.Script.Serialization;
-using gartaro.mod.seed.View;
 
 namespace valvinia.rmyf
 {

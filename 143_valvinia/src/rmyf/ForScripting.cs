@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using valvinia.wbi;
-using gartaro.mod.seed.View;
 using log4net;
 using System.Security.Policy;
 using valvinia.brilevan;
@@ -79,7 +78,7 @@ namespace valvinia.rmyf
                         default:
                             // An unknown action name is reported as a bad request. It passes
                             // through the catch below too, so it is also registered.
-                            throw new ForScripting.BadRequestException("unexpected action " + action);
+                            throw new valvinia.wbi.ajax.BadRequestException("unexpected action " + action);
                     }
                 } catch (Exception ex)
                 {

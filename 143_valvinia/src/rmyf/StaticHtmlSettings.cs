@@ -1,6 +1,4 @@
 using valvinia.wbi;
-using gartaro.mod.seed;
-using gartaro.mod.seed.View;
 using System.Security.Policy;
 
 namespace valvinia.rmyf

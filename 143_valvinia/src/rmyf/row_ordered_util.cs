@@ -14,7 +14,7 @@ namespace valvinia.rmyf
             else строка.id_External = ответ_по_счёту.id;
             return строка;
         }
-        public static valvinia.rmyf.sync.row_ordered по_заказу(this valvinia.brilevan.На_заказ_по_счёту ответ_по_счёту, valvinia.Backend.to_order заказ_по_счёту)
+        public static valvinia.rmyf.sync.row_ordered по_заказу(this valvinia.brilevan.На_заказ_по_счёту ответ_по_счёту, valvinia.rmyf.Backend.to_order заказ_по_счёту)
         {
             valvinia.rmyf.sync.row_ordered строка = не_заказанный(ответ_по_счёту);
             строка.id_BExtract = заказ_по_счёту.id_BExtract;

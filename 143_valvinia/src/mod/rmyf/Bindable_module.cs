@@ -1,6 +1,6 @@
 using valvinia.bend.jqgrid;
 using valvinia.db;
-using valvinia.mod.rmyf.bind_ama;
+using valvinia.mod.rmyf.bind_gartaro;
 using System;
 using System.Collections.Generic;
 using System.Runtime.Remoting;

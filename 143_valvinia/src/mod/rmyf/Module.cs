@@ -1,6 +1,6 @@
 using valvinia.bend.jqgrid;
 using valvinia.db;
-using valvinia.mod.rmyf.bind_ama;
+using valvinia.mod.rmyf.bind_gartaro;
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
@@ -98,8 +98,8 @@ namespace valvinia.mod.rmyf
             Unregister_sponsor_for_external_methods();
         }
 
-        private bind_ama.IМетоды m_external_methods = null;
-        public bind_ama.IМетоды связь_с_LORDATEC {
+        private bind_gartaro.IМетоды m_external_methods = null;
+        public bind_gartaro.IМетоды связь_с_LORDATEC {
             get
             {
                 return m_external_methods;

@@ -1,5 +1,4 @@
 using valvinia.bend;
-using valvinia.dbo;
 using valvinia.brilevan;
 
 namespace valvinia.rmyf.sync

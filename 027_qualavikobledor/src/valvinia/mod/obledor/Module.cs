@@ -4,7 +4,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using valvinia.mod;
-using valvinia.mod.obledor.bind_ama;
+using valvinia.mod.obledor.bind_gartaro;
 using qualavik.obledor.Documents;
 using qualavik.obledor.Helpers;
 using qualavik.obledor.Model;
@@ -21,7 +21,7 @@ namespace valvinia.mod.obledor
 	[ComVisible(true)]
 	public class Module : MarshalByRefObject, IModule, valvinia.mod.IModule
 	{
-		public valvinia.mod.obledor.bind_ama.IМетоды связь_с_LORDATEC { get; set; }
+		public valvinia.mod.obledor.bind_gartaro.IМетоды связь_с_LORDATEC { get; set; }
 		private System.Windows.Forms.IWin32Window _owner;
 
 		public System.Windows.Forms.IWin32Window Owner
