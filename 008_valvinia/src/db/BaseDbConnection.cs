@@ -226,6 +226,10 @@ namespace valvinia.db
                     dbparam.Value = value;
                 else
                     dbparam.Value = value.ToString();
+                // Npgsql 4 types a string as text, which PostgreSQL does not compare with numbers or
+                // dates; sent untyped, the server reads the text as the column's type.
+                if (dbparam is Npgsql.NpgsqlParameter npgsql_param && null != value && !(value is byte[]))
+                    npgsql_param.NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Unknown;
                 cmd_Parameters.Add(dbparam);
             }
         }

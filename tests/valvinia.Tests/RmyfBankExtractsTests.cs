@@ -1,0 +1,73 @@
+using System.Collections.Generic;
+using System.Linq;
+using valvinia.db;
+using Xunit;
+
+namespace valvinia.Tests
+{
+    /// <summary>
+    /// The bank statements page of amod.rmyf: its actions go through rmyf.ForScripting to the
+    /// module backend over a database that the module's own migrations create.
+    /// </summary>
+    public class RmyfBankExtractsTests : IClassFixture<PgDatabase>
+    {
+        readonly PgDatabase m_db;
+        readonly HostBind m_host = new HostBind();
+
+        public RmyfBankExtractsTests(PgDatabase db)
+        {
+            m_db = db;
+            // the module registers its jqgrid query builders when the host first creates it
+            new valvinia.mod.rmyf.Module().Dispose();
+            valvinia.mod.rmyf.Migration.актуализировать_схему_базы_данных(db.ConnectionString);
+            // a second run finds migration 001 recorded and does nothing
+            valvinia.mod.rmyf.Migration.актуализировать_схему_базы_данных(db.ConnectionString);
+            PgDatabase.Execute(db.ConnectionString, @"
+                delete from rmyf_bextract; delete from rmyf_debtor; delete from rmyf_manager;
+                insert into rmyf_manager (id_Manager, INN, LastName) values (1, '770000000001', 'Петров');
+                insert into rmyf_debtor (id_Debtor, INN, LastName, FirstName, MiddleName) values (1, '500100732259', 'Иванов', 'Иван', 'Иванович'), (2, '500100732260', 'Сидоров', 'Пётр', 'Ильич');
+                insert into rmyf_bextract (id_BExtract, id_Debtor, id_Manager, AccountNumber, DateStart, DateFinish, TimeLastChange)
+                values (1, 1, 1, '40817810000000000001', '2024-01-01', '2024-01-31', '2024-02-01 10:00'),
+                       (2, 2, 1, '40817810000000000002', '2024-02-01', '2024-02-29', '2024-03-01 10:00'),
+                       (3, 1, 1, '40817810000000000003', '2024-03-01', '2024-03-31', '2024-04-01 10:00');");
+        }
+
+        object Act(string action, Dictionary<string, string> url_args)
+        {
+            var backend = new valvinia.rmyf.Backend { connection = Connection.Create(m_db.ConnectionString), связь_с_LORDATEC = m_host };
+            return valvinia.rmyf.ForScripting.Actions(backend)("index.html", action, url_args, null);
+        }
+
+        [Fact]
+        public void Jqgrid_lists_statements_newest_first_and_filters_by_debtor()
+        {
+            dynamic all = Act("bextract.jqgrid", new Dictionary<string, string> { { "rows", "2" }, { "page", "1" } });
+            Assert.Equal(3, (int)all.records);
+            Assert.Equal(2, (int)all.total);
+            var ids = ((IEnumerable<dynamic>)all.rows).Select(r => (int)r.id_BExtract).ToList();
+            Assert.Equal(new[] { 3, 2 }, ids);
+            Assert.Equal("Иванов И.И.", (string)((IEnumerable<dynamic>)all.rows).First().Должник);
+            Assert.Equal("01.03.2024", (string)((IEnumerable<dynamic>)all.rows).First().С_даты);
+
+            dynamic filtered = Act("bextract.jqgrid", new Dictionary<string, string> {
+                { "rows", "10" }, { "page", "1" },
+                { "filters", "{\"groupOp\":\"AND\",\"rules\":[{\"field\":\"Должник\",\"op\":\"bw\",\"data\":\"Сид\"}]}" } });
+            Assert.Equal(1, (int)filtered.records);
+            Assert.Equal(2, (int)((IEnumerable<dynamic>)filtered.rows).Single().id_BExtract);
+        }
+
+        [Fact]
+        public void Delete_record_removes_only_that_statement()
+        {
+            Act("bextract.delete-record", new Dictionary<string, string> { { "id_BExtract", "2" } });
+            dynamic all = Act("bextract.jqgrid", new Dictionary<string, string> { { "rows", "10" } });
+            Assert.Equal(new[] { 3, 1 }, ((IEnumerable<dynamic>)all.rows).Select(r => (int)r.id_BExtract).ToArray());
+        }
+
+        [Fact]
+        public void Unknown_action_is_a_bad_request()
+        {
+            Assert.Throws<valvinia.wbi.ajax.BadRequestException>(() => Act("bextract.no-such-action", new Dictionary<string, string>()));
+        }
+    }
+}
