@@ -1,13 +1,7 @@
 using System;
-using Store;
-using qualavik.rmcv.db;
 using Npgsql;
 using System.Data;
 using System.Text;
-using qualavik.rmyf.controls;
-using qualavik.ext.roamp;
-using qualavik.ext.memo;
-using valvinia.alravio.item_groups;
 
 namespace valvinia.alravio
 {

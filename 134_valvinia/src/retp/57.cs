@@ -1,7 +1,6 @@
 namespace valvinia.retp
 {
     using System.Collections.Generic;
-    using qualavik.retp.seed;
     using Npgsql;
 
     public static partial class ИГ_для_торгов

@@ -1,17 +1,3 @@
-using Ext;
-using Ext.db;
-using Ext.resk;
-using Ext.rosa;
-using Ext.rpss;
-using Ext.rsem;
-using Ext.rsks;
-using Ext.amr;
-using Ext.amr.forms.widgets;
-using Ext.amr.rti;
-using Ext.amr.types;
-using Ext.amr.forms;
-using Ext.rmyf;
-using Ext.rpss.widgets;
 using Npgsql;
 using System;
 using System.Collections.Generic;

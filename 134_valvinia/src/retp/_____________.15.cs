@@ -1,6 +1,3 @@
-using valvinia.аоз_амод;
-using valvinia.рект1;
-using valvinia.рект1.запросы;
 using System.Collections.Generic;
 using System.Web.Script.Serialization;
 

@@ -2,11 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using gartaro;
-using gartaro.helpers;
-using amod.rbnk;
-using amod.resk;
-using amod.retp;
-using amod.rmyf;
 
 namespace valvinia.retp
 {

@@ -1,12 +1,5 @@
-using valvinia.rosa;
-using valvinia.rpss;
 using qualavik;
-using qualavik.evrono;
 using qualavik.obledor;
-using qualavik.obledor.field;
-using qualavik.rsks;
-using qualavik.rsks.field;
-using qualavik.store.postgres;
 using log4net;
 using Npgsql;
 using System.Collections.Generic;

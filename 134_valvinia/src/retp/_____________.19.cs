@@ -3,19 +3,9 @@ using System.Xml.Serialization;
 using System.ServiceModel;
 using System.ServiceModel.Web;
 using Npgsql;
-using AMOD;
 using NpgsqlTypes;
-using InflationAPI;
-using STL_UR.ENP_PTUAPI;
-using Аналитика.КЛАДР;
-using Аналитика.ФНС;
-using Аналитика.Электронный_документ;
-using NVelocity.App;
-using MSOfficeTemplater;
 using Microsoft.Office.Interop.Word;
-using DaData;
 using System.Web.Script.Serialization;
-using amogz.domchange;
 
 namespace valvinia.retp
 {

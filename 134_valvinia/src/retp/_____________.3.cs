@@ -2,8 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 using System.Web.Script.Serialization;
-using gartaro.mod.store;
-using qualavik.rsks.list;
 
 namespace valvinia.retp
 {

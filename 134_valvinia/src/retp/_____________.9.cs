@@ -1,22 +1,7 @@
-using gartaro.retp;
-using gartaro.retp.закупки;
-using gartaro.retp.электроннаябиржа;
-using gartaro.rnsi;
-using gartaro.rq;
-using gartaro.rs;
-using gartaro.ss;
-using valvinia.лимиты_рфбу;
-using qualavik.rnsi.seed;
-using qualavik.rq.seed;
-using qualavik.rskm.seed;
-using qualavik.rthm.seed;
-using qualavik.ss.seed;
 using System;
 using System.Data;
 using System.Data.Common;
 using valvinia.retp.item_groups;
-using qualavik.retp.seed;
-using gartaro.retp.КМ_снабжение;
 
 namespace valvinia.retp
 {

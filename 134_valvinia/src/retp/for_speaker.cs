@@ -1,14 +1,7 @@
-using qualavik.reg;
-using qualavik.std;
-using qualavik.dnn;
-using qualavik.evrono;
 
 using gartaro.mod;
-using gartaro.mod.sql;
 
 using F = qualavik.spred.F;
-using qualavik.spred;
-using qualavik.spred.runtime;
 
 namespace valvinia.retp
 {

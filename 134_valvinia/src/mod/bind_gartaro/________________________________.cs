@@ -6,7 +6,6 @@ using System.Security.AccessControl;
 using System.Security.Principal;
 
 using valvinia.mod;
-using qualavik.rsks.client_;
 using System.Windows.Forms;
 
 namespace valvinia.mod.bind_gartaro {

@@ -4,7 +4,6 @@ using System.Data.SqlClient;
 using System.Xml.Serialization;
 using System.Transactions;
 using log4net;
-using valvinia.store.model;
 
 using SCS = System.Configuration;
 

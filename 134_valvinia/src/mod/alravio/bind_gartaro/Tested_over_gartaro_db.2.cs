@@ -2,19 +2,7 @@ using valvinia.db;
 using valvinia.mod.alravio.efrsb;
 using System;
 using System.Linq;
-using valvinia.enums;
-using valvinia.mod.alravio.field;
-using valvinia.mod.alravio.ext;
-using valvinia.mod.alravio.dic;
-using valvinia.mod.alravio.rtf;
-using valvinia.mod.alravio.photo;
-using valvinia.mod.alravio.procedure_publication;
-using valvinia.mod.alravio.zip;
-using valvinia.enums.type_document;
 using valvinia.mod.evrono;
-using valvinia.mod.alravio.journal;
-using valvinia.mod.alravio.moved;
-using valvinia.common;
 using valvinia.mod.alravio.procedure;
 
 namespace valvinia.mod.alravio.bind_gartaro

@@ -5,15 +5,10 @@ using System.Windows.Forms;
 using System.Net.Mail;
 using System.Activities;
 using Npgsql;
-using amod.dbf;
 using System.Data.SqlClient;
 using System.Collections;
-using amod.regs.docx;
-using amod.ymq;
 using System.Xml.Serialization;
 using System.Security.Cryptography;
-using amod.protect;
-using amod.boxing;
 
 using System.Runtime.ExceptionServices;
 using log4net;
@@ -21,14 +16,9 @@ using log4net.Repository.Hierarchy;
 using log4net.Appender;
 using log4net.Core;
 using log4net.Layout;
-using amod.regextext;
-using amod.lock_1;
-using amod.dcred;
 using sys=Microsoft.VisualBasic.Interaction;
 using System.Runtime.Remoting.Messaging;
 using System.Dynamic;
-using amod.google;
-using amod.ireg;
 
 namespace valvinia.mod.alravio.bind_gartaro
 {

@@ -8,17 +8,12 @@ using System.Web.Script.Serialization;
 
 using bc3 = valvinia.db.bind_common3.Фабрики;
 
-using gartaro.utility2;
 
 using dbResultSet = gartaro.utility2.Rows;
 using Rows = gartaro.utility2.Rows;
 
-using db_extension_1;
-using db_extension1;
-using db_extension3;
 
 using gartaro;
-using valvinia.mod.alravio.debtor.КМ;
 using valvinia.retp;
 
 

@@ -1,5 +1,3 @@
-using valvinia.mod.alravio.debtor.КМ;
-using valvinia.mod.alravio.debtor.КМ.select2;
 using valvinia.retp;
 using System;
 using System.Collections.Generic;

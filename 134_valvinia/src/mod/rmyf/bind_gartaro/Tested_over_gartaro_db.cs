@@ -9,8 +9,6 @@ using System.Configuration;
 
 using valvinia.db;
 
-using valvinia.mod.rmyf.select2;
-using valvinia.mod.rmyf.select2.baccount;
 using valvinia.mod.rmyf;
 
 namespace valvinia.mod.rmyf.bind_gartaro

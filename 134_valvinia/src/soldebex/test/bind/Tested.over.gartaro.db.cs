@@ -1,13 +1,10 @@
 using valvinia.db;
 using valvinia.mod.bind_gartaro;
-using valvinia.mod.manproc.db;
 using valvinia.mod.soldebex.bind_gartaro;
-using valvinia.mod.soldebex.db;
 using System;
 using System.Data;
 using System.Linq;
 using System.Runtime.Remoting.Lifetime;
-using WindowsFormsApplication1;
 using 计算 = valvinia.мат.таб.rsks.СуммыСписка;
 
 namespace valvinia.soldebex.test.bind

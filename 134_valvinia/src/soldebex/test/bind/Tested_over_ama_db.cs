@@ -1,11 +1,8 @@
 using valvinia.db;
 using valvinia.mod;
 using valvinia.mod.bind_ama;
-using valvinia.mod.soldebex.bind_ama;
 using valvinia.mod.soldebex.models.documents;
-using valvinia.soldebex.services.dev_ama;
 using torlavan;
-using torlavan.orm.queries;
 using System;
 using System.Collections.Generic;
 using System.Data;

@@ -1,13 +1,8 @@
 using System;
 using valvinia.mod.soldebex.bind_gartaro;
-using gartaro.soldebex.bind;
 
 namespace valvinia.soldebex.test.bind
 {
-    using gartaro.bind;
-    using gartaro.mod.bind;
-    using gartaro.mod.store;
-    using gartaro.mod.test;
     using valvinia.mod.bind_gartaro;
 
     /// <summary>

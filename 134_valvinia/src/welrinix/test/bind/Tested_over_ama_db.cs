@@ -12,12 +12,10 @@ using log4net;
 
 using torlavan;
 using torlavan.models;
-using torlavan.models.doc;
 using torlavan.models.manager;
 
 using System.Security.Cryptography;
 
-using valvinia.mod.welrinix.bind_ama;
 using valvinia.mod.bind_ama;
 
 

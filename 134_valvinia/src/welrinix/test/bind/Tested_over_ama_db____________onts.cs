@@ -2,7 +2,6 @@ namespace valvinia.welrinix.test.bind
 {
     using System;
     using System.Collections.Generic;
-    using valvinia.mod.welrinix.bind_ama;
     using bdl = valvinia.mod;
     using System.Security.Cryptography.X509Certificates;
     using System.Linq;
