@@ -1,6 +1,3 @@
-using DigitalSignatureManager.Utilities;
-using DigitalSignatureManager.ViewModels.PagesViewModels;
-using DigitalSignatureManager.ViewModels.Windows;
 using System;
 using System.Diagnostics;
 using System.Windows;

@@ -1,5 +1,4 @@
-using DigitalSignatureManager.Utilities;
-using DigitalSignatureManager.ViewModels.MainViewModel;
+using static DigitalSignatureManager.ViewModels.MainViewModel;
 using System.Windows.Input;
 
 namespace DigitalSignatureManager.Commands

@@ -1,5 +1,4 @@
 using DigitalSignatureManager.ViewModels;
-using DigitalSignatureManager.ViewModels.MainViewModel;
 using System.IO;
 using System.Security.Cryptography.X509Certificates;
 

@@ -45,5 +45,65 @@ namespace DigitalSignatureManager.Properties {
                 resourceCulture = value;
             }
         }
+        
+        internal static string WinTitle {
+            get {
+                return ResourceManager.GetString("WinTitle", resourceCulture);
+            }
+        }
+        
+        internal static string ArbitrWinTitle {
+            get {
+                return ResourceManager.GetString("ArbitrWinTitle", resourceCulture);
+            }
+        }
+        
+        internal static string Sig {
+            get {
+                return ResourceManager.GetString("Sig", resourceCulture);
+            }
+        }
+        
+        internal static string Close {
+            get {
+                return ResourceManager.GetString("Close", resourceCulture);
+            }
+        }
+        
+        internal static string LoggerInstanceName {
+            get {
+                return ResourceManager.GetString("LoggerInstanceName", resourceCulture);
+            }
+        }
+        
+        internal static string AlertButton {
+            get {
+                return ResourceManager.GetString("AlertButton", resourceCulture);
+            }
+        }
+        
+        internal static string SuccessButton {
+            get {
+                return ResourceManager.GetString("SuccessButton", resourceCulture);
+            }
+        }
+        
+        internal static string ErrorButton {
+            get {
+                return ResourceManager.GetString("ErrorButton", resourceCulture);
+            }
+        }
+        
+        internal static string WrapButton {
+            get {
+                return ResourceManager.GetString("WrapButton", resourceCulture);
+            }
+        }
+        
+        internal static string Width300 {
+            get {
+                return ResourceManager.GetString("Width300", resourceCulture);
+            }
+        }
     }
 }
