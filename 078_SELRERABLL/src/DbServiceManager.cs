@@ -76,7 +76,7 @@ namespace SELRERA.BLL
 
         #endregion
 
-        public DbServiceManager(ConnectionInfoModel model, DbTypes dbType = DbTypes.Unknown)
+        public DbServiceManager(ConnectionInfoModel model, SELRERA.DB.DbTypes dbType = SELRERA.DB.DbTypes.Unknown)
         {
             // Configures log4net from the application config on every construction.
             log4net.Config.XmlConfigurator.Configure();

@@ -141,11 +141,10 @@ namespace SELRERA.DB
                        Host = _model.DbServer,
                        Port = port,
                        Database = _model.DbName,
-                       UserName = _model.DbUser,
+                       Username = _model.DbUser,
                        Password = _model.DbPassword,
                        CommandTimeout = commandTimeout,
                        Pooling = pooling,
-                       SSL = _model.Ssl,
                        SslMode = _model.Ssl
                              ? SslMode.Require
                              : SslMode.Disable

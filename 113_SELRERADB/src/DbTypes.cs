@@ -4,6 +4,7 @@ namespace SELRERA.DB
     {
         Unknown,
         MsAccess,
-        PostgreSql
+        PostgreSql,
+        Litedb
     }
 }

@@ -19,7 +19,7 @@ namespace SELRERA.BLL.Repositories
         /// </summary>
         public override RegulationContactDbModel GetById(Guid id)
         {
-            return DbCommands.Select<RegulationContactDbModel>(_conn, t => t.RegulationContactId == id, top: 1).FirstOrDefault();
+            return DbCommands.Select<RegulationContactDbModel>(_conn, t => t.RegulationContactId == id, limit: 1).FirstOrDefault();
         }
     }
 }

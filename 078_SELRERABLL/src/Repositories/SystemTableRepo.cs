@@ -25,7 +25,7 @@ namespace SELRERA.BLL.Repositories
         /// </summary>
         public SystemTableDbModel GetByKey(string key)
         {
-            return base.GetByParams(t => t.Key == key, top: 1).FirstOrDefault();
+            return base.GetByParams(t => t.Key == key, limit: 1).FirstOrDefault();
         }
     }
 }

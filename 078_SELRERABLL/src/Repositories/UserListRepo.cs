@@ -18,7 +18,7 @@ namespace SELRERA.BLL.Repositories
         /// </summary>
         public override UserListDbModel GetById(Guid id)
         {
-            return DbCommands.Select<UserListDbModel>(_conn, t => t.SyncId == id, top: 1).FirstOrDefault();
+            return DbCommands.Select<UserListDbModel>(_conn, t => t.SyncId == id, limit: 1).FirstOrDefault();
         }
     }
 }

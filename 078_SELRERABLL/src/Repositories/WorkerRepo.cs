@@ -20,7 +20,7 @@ namespace SELRERA.BLL.Repositories
 
         public override WorkerDbModel GetById(Guid id)
         {
-            return DbCommands.Select<WorkerDbModel>(_conn, t => t.WorkerId == id, top:1).FirstOrDefault();
+            return DbCommands.Select<WorkerDbModel>(_conn, t => t.WorkerId == id, limit: 1).FirstOrDefault();
         }
 
         public IEnumerable GetLinked(Guid contactId)

@@ -81,13 +81,13 @@ namespace SELRERA.BLL.Utilities
             // the three.
             var result = (from t in h
                           where t.Queue >= 11 && t.Queue <= 15
-                          select GetProcedureName(dbService, t.ManProcId)).Distinct().GroupBy(t => Section.CredictorRegistersReq);
+                          select GetProcedureName(dbService, t.ManProcId)).Distinct().GroupBy(t => Section.CurrentClaim);
             var result2 = (from t in h
                            where t.Queue == 100
-                           select GetProcedureName(dbService, t.ManProcId)).Distinct().GroupBy(t => Section.CredictorRegistersReal);
+                           select GetProcedureName(dbService, t.ManProcId)).Distinct().GroupBy(t => Section.LivingQuarters);
             var result3 = (from t in h
                            where !(t.Queue >= 11 && t.Queue <= 15) && t.Queue != 100
-                           select GetProcedureName(dbService, t.ManProcId)).Distinct().GroupBy(t => Section.CredictorRegisters);
+                           select GetProcedureName(dbService, t.ManProcId)).Distinct().GroupBy(t => Section.CreditorRegistry);
             // Concat keeps the order of the sections: the 11 to 15 range first, then 100, then the
             // rest.
             return result.Concat(result2).Concat(result3);
@@ -128,15 +128,15 @@ namespace SELRERA.BLL.Utilities
             // with a constant key turns each list into a single group, or into none when the list
             // is empty.
             return ((((from t in result
-                       select GetProcedureName(dbService, t)).Distinct().GroupBy(t => Section.DebtorControlPerson).Concat
+                       select GetProcedureName(dbService, t)).Distinct().GroupBy(t => Section.Declarants).Concat
                        ((from t in result2
-                         select GetProcedureName(dbService, t)).Distinct().GroupBy(t => Section.DebtorContactsLegalOfficials))).Concat
+                         select GetProcedureName(dbService, t)).Distinct().GroupBy(t => Section.LawCourts))).Concat
                        ((from t in result3
-                         select GetProcedureName(dbService, t)).Distinct().GroupBy(t => Section.Newspaper))).Concat
+                         select GetProcedureName(dbService, t)).Distinct().GroupBy(t => Section.Newspapers))).Concat
                        ((from t in result5
-                         select GetProcedureName(dbService, t)).Distinct().GroupBy(t => Section.Rosreestr))).Concat
+                         select GetProcedureName(dbService, t)).Distinct().GroupBy(t => Section.RosReestr))).Concat
                        ((from t in result4
-                         select GetProcedureName(dbService, t)).Distinct().GroupBy(t => Section.ProcedureOwner));
+                         select GetProcedureName(dbService, t)).Distinct().GroupBy(t => Section.RegistryOwners));
         }
         private static IEnumerable<IGrouping<Section, string>> GetSection(IContactLink link, Guid contactId, DbServiceManager dbService)
         {
@@ -152,17 +152,17 @@ namespace SELRERA.BLL.Utilities
                 case DebtorContactsRepo dgs:
                     // Debtor-side records resolve to debtor names, so isProcedure is false.
                     // Claimants, control persons and mail resolve through their procedure.
-                    return GetSection(contacts.Cast<DebtorContactsDbModel>().Select(t => t.DebtorId), false, Section.DebtorContacts, dbService);
+                    return GetSection(contacts.Cast<DebtorContactsDbModel>().Select(t => t.DebtorId), false, Section.LinkedProcedure, dbService);
                 case DebtorAccountRepo dat:
-                    return GetSection(contacts.Cast<DebtorAccountDbModel>().Select(t => t.DebtorId), false, Section.DebtorAccounts, dbService);
+                    return GetSection(contacts.Cast<DebtorAccountDbModel>().Select(t => t.DebtorId), false, Section.DeptorAccount, dbService);
                 case WorkerRepo wr:
-                    return GetSection(contacts.Cast<WorkerDbModel>().Select(t => t.DebtorId), false, Section.DebtorWorker, dbService);
+                    return GetSection(contacts.Cast<WorkerDbModel>().Select(t => t.DebtorId), false, Section.Workers, dbService);
                 case DebtorRepo dbr:
                     return GetSection(contacts.Cast<DebtorDbModel>());
                 case DebtorsDebtRepo dr:
-                    return GetSection(contacts.Cast<DebtorsDebtDbModel>().Select(t => t.ManProcId), true, Section.TheClaimants, dbService);
+                    return GetSection(contacts.Cast<DebtorsDebtDbModel>().Select(t => t.ManProcId), true, Section.Debitors, dbService);
                 case ControlPersonRepo cr:
-                    return GetSection(contacts.Cast<ControlPersonDbModel>().Select(t => t.ManProcId), true, Section.CreditorsOtherRegistry, dbService);
+                    return GetSection(contacts.Cast<ControlPersonDbModel>().Select(t => t.ManProcId), true, Section.ControlPersons, dbService);
                 case MailOutRepo mo:
                     return GetSection(contacts.Cast<MailOutDbModel>().Select(t => t.ManProcId), true, Section.MailOut, dbService);
                 case MailInRepo mi:
@@ -182,7 +182,7 @@ namespace SELRERA.BLL.Utilities
         private static IEnumerable<IGrouping<Section, string>> GetSection(IEnumerable<DebtorDbModel> debtors)
         {
             // Unlike the other sections, debtor names are not made distinct here.
-            return debtors.Select(t => t.Name).GroupBy(t => Section.ManagerProcedure);
+            return debtors.Select(t => t.Name).GroupBy(t => Section.Ifns);
         }
         public static string ProcedureShortNameById(this DbServiceManager dbService, Guid id)
         {

@@ -20,22 +20,22 @@ namespace SELRERA.BLL.Utilities
         {
             switch (section)
             {
-                case Section.Own: return "Привязан к";
-                case Section.CreditorDebtor: return "Является конкурсным кредитором в";
-                case Section.CurrentDebtor: return "Является текущим кредитором в";
-                case Section.ConstructionMember: return "Является участником строительства в";
-                case Section.Debtor: return "Является дебитором в";
-                case Section.Appplicant: return "Является заявителем в";
-                case Section.SroContact: return "Указан как печатный орган в";
-                case Section.Worker: return "Является работником";
-                case Section.ArbitrManager: return "Является контролирующим органом в";
+                case Section.LinkedProcedure: return "Привязан к";
+                case Section.CreditorRegistry: return "Является конкурсным кредитором в";
+                case Section.CurrentClaim: return "Является текущим кредитором в";
+                case Section.LivingQuarters: return "Является участником строительства в";
+                case Section.Debitors: return "Является дебитором в";
+                case Section.Declarants: return "Является заявителем в";
+                case Section.Newspapers: return "Указан как печатный орган в";
+                case Section.Workers: return "Является работником";
+                case Section.ControlPersons: return "Является контролирующим органом в";
                 case Section.MailOut: return "Зарегистрировано исходящее письмо в";
                 case Section.MailIn: return "Зарегистрировано входящее письмо в";
-                case Section.Rosreestr: return "Указан как контролирующий/уполномоченный орган Росреестр в";
-                case Section.Registrar: return "Является держателем реестра в";
-                case Section.RegulatingBody: return "Указан как ИФНС у";
-                case Section.ArbitrCourt: return "Указан как суд в";
-                case Section.DebtorAccount: return "Используется в списке счетов";
+                case Section.RosReestr: return "Указан как контролирующий/уполномоченный орган Росреестр в";
+                case Section.RegistryOwners: return "Является держателем реестра в";
+                case Section.Ifns: return "Указан как ИФНС у";
+                case Section.LawCourts: return "Указан как суд в";
+                case Section.DeptorAccount: return "Используется в списке счетов";
             }
 
             // Sections not listed give an empty prefix.
@@ -49,22 +49,22 @@ namespace SELRERA.BLL.Utilities
         {
             switch (section)
             {
-                case Section.Own: return GetNumEnding(count, new[] { "должнику", "должникам", "должникам" });
-                case Section.CreditorDebtor: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
-                case Section.CurrentDebtor: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
-                case Section.ConstructionMember: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
-                case Section.Debtor: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
-                case Section.Appplicant: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
-                case Section.SroContact: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
-                case Section.Worker: return GetNumEnding(count, new[] { "должника", "должников", "должников" });
-                case Section.ArbitrManager: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
+                case Section.LinkedProcedure: return GetNumEnding(count, new[] { "должнику", "должникам", "должникам" });
+                case Section.CreditorRegistry: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
+                case Section.CurrentClaim: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
+                case Section.LivingQuarters: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
+                case Section.Debitors: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
+                case Section.Declarants: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
+                case Section.Newspapers: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
+                case Section.Workers: return GetNumEnding(count, new[] { "должника", "должников", "должников" });
+                case Section.ControlPersons: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
                 case Section.MailOut: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
                 case Section.MailIn: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
-                case Section.Rosreestr: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
-                case Section.Registrar: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
-                case Section.RegulatingBody: return GetNumEnding(count, new[] { "должника", "должников", "должников" });
-                case Section.ArbitrCourt: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
-                case Section.DebtorAccount: return GetNumEnding(count, new[] { "должника", "должников", "должников" });
+                case Section.RosReestr: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
+                case Section.RegistryOwners: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
+                case Section.Ifns: return GetNumEnding(count, new[] { "должника", "должников", "должников" });
+                case Section.LawCourts: return GetNumEnding(count, new[] { "процедуре", "процедурах", "процедурах" });
+                case Section.DeptorAccount: return GetNumEnding(count, new[] { "должника", "должников", "должников" });
             }
 
             return string.Empty;
