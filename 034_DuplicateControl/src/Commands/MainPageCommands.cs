@@ -24,7 +24,7 @@ namespace DuplicateControl.Commands
             // A null or empty term only shows a message; nothing is navigated or searched.
             if (string.IsNullOrEmpty(term))
             {
-                MessageBox.Show(Localization.StringTable.GetString72());
+                MessageBox.Show(Localization.StringResources.GetString72());
                 return;
             }
 
@@ -32,7 +32,7 @@ namespace DuplicateControl.Commands
             // copy.
             ResultPageViewModel.ViewModel.Term = term;
 
-            PageNavigation.NavigatePage.Execute(Application.Current.FindResource(Localization.StringTable.GetString73()));
+            PageNavigation.NavigatePage.Execute(Application.Current.FindResource(Localization.StringResources.GetString73()));
 
             ViewModel.Term = string.Empty; // Clear the search phrase
             ResultPageCommands.FindCommand.Execute(null); // Start immediately

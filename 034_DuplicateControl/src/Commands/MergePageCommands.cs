@@ -49,8 +49,8 @@ namespace DuplicateControl.Commands
                 }
                 catch (Exception ex)
                 {
-                    App.Log.Error(ex);
-                    MessageBox.Show(Localization.StringTable.GetString17() + ex.Message);
+                    App.Logger.Error(ex);
+                    MessageBox.Show(Localization.StringResources.GetString17() + ex.Message);
                 }
             }));
 
@@ -107,8 +107,8 @@ namespace DuplicateControl.Commands
                 }
                 catch (Exception ex)
                 {
-                    App.Log.Error(ex);
-                    MessageBox.Show(Localization.StringTable.GetString17() + ex.Message);
+                    App.Logger.Error(ex);
+                    MessageBox.Show(Localization.StringResources.GetString17() + ex.Message);
                 }
 
                 MainViewModel.ViewModel.IsPreload = false;

@@ -1,4 +1,3 @@
-using SELRERA.BLL.Services;
 using DuplicateControl.Converters;
 using DuplicateControl.ViewModels;
 using Microsoft.Win32;
@@ -123,7 +122,7 @@ namespace DuplicateControl.Commands
                 // A LiteDB connection with no path falls back to the default database file. It is
                 // turned into a full path from the working directory and written back, so the user
                 // sees which file was used.
-                if (StartupViewModel.ViewModel.DbModel.GetDbType() == SELRERA.BLL.DbTypes.Litedb &&
+                if (StartupViewModel.ViewModel.DbModel.GetDbType() == SELRERA.DB.DbTypes.Litedb &&
                     string.IsNullOrWhiteSpace(StartupViewModel.ViewModel.DbModel.DbPath))
                 {
                     var buffPath = new FileInfo(Strings.DuplicateControlDbPath);

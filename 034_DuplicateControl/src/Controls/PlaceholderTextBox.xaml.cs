@@ -10,15 +10,15 @@ namespace DuplicateControl.Controls
         /// look the property up by that name.
         /// </summary>
         public static readonly DependencyProperty PlaceholderProperty =
-                                        DependencyProperty.Register(Localization.StringTable.GetString67(), typeof(string), typeof(PlaceholderTextBox),
+                                        DependencyProperty.Register(Localization.StringResources.GetString67(), typeof(string), typeof(PlaceholderTextBox),
                                         new PropertyMetadata(null));
 
         /// <summary>
         /// Text defaults to a string-table value, not null.
         /// </summary>
         public static readonly DependencyProperty TextProperty =
-                                        DependencyProperty.Register(Localization.StringTable.GetString68(), typeof(string), typeof(PlaceholderTextBox),
-                                        new PropertyMetadata(Localization.StringTable.GetString69()));
+                                        DependencyProperty.Register(Localization.StringResources.GetString68(), typeof(string), typeof(PlaceholderTextBox),
+                                        new PropertyMetadata(Localization.StringResources.GetString69()));
 
         public PlaceholderTextBox()
         {

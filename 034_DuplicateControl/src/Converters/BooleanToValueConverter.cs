@@ -18,14 +18,14 @@ namespace DuplicateControl.Converters
             if (value is bool)
                 val = (bool)value;
             else
-                throw new Exception(Localization.StringTable.GetString56());
+                throw new Exception(Localization.StringResources.GetString56());
 
             var pars = parameter as object[];
 
             if (pars != null)
             {
                 if (pars.Length != 2)
-                    throw new Exception(Localization.StringTable.GetString57());
+                    throw new Exception(Localization.StringResources.GetString57());
 
                 return val ? pars[0] : pars[1];
             }
@@ -43,7 +43,7 @@ namespace DuplicateControl.Converters
             if (pars != null)
             {
                 if (pars.Length != 2)
-                    throw new Exception(Localization.StringTable.GetString57());
+                    throw new Exception(Localization.StringResources.GetString57());
 
                 // True only when value is the very object in pars[0]; anything else maps back to
                 // false.

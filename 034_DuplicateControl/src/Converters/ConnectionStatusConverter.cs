@@ -32,18 +32,18 @@ namespace DuplicateControl.Converters
             switch (status)
             {
                 case ConnectionStatus.Closed:
-                    return Localization.StringTable.GetString58();
+                    return Localization.StringResources.GetString58();
                 case ConnectionStatus.DbError:
-                    return Localization.StringTable.GetString59();
+                    return Localization.StringResources.GetString59();
                 case ConnectionStatus.DbNewVersion:
-                    return Localization.StringTable.GetString60();
+                    return Localization.StringResources.GetString60();
                 case ConnectionStatus.DbOldVersion:
-                    return Localization.StringTable.GetString61();
+                    return Localization.StringResources.GetString61();
                 case ConnectionStatus.Ok:
-                    return Localization.StringTable.GetString62();
+                    return Localization.StringResources.GetString62();
                 // Any status not listed above throws ArgumentException.
                 default:
-                    throw new ArgumentException(Localization.StringTable.GetString63(), Localization.StringTable.GetString64());
+                    throw new ArgumentException(Localization.StringResources.GetString63(), Localization.StringResources.GetString64());
             }
         }
 
@@ -53,22 +53,22 @@ namespace DuplicateControl.Converters
         /// </summary>
         public static ConnectionStatus ConvertToStatus(string status)
         {
-            if (status == Localization.StringTable.GetString58())
+            if (status == Localization.StringResources.GetString58())
                 return ConnectionStatus.Closed;
 
-            if (status == Localization.StringTable.GetString59())
+            if (status == Localization.StringResources.GetString59())
                 return ConnectionStatus.DbError;
 
-            if (status == Localization.StringTable.GetString60())
+            if (status == Localization.StringResources.GetString60())
                 return ConnectionStatus.DbNewVersion;
 
-            if (status == Localization.StringTable.GetString61())
+            if (status == Localization.StringResources.GetString61())
                 return ConnectionStatus.DbOldVersion;
 
-            if (status == Localization.StringTable.GetString62())
+            if (status == Localization.StringResources.GetString62())
                 return ConnectionStatus.Ok;
 
-            throw new ArgumentException(Localization.StringTable.GetString63(), Localization.StringTable.GetString64());
+            throw new ArgumentException(Localization.StringResources.GetString63(), Localization.StringResources.GetString64());
         }
     }
 }
