@@ -232,18 +232,9 @@ namespace App.Http
       {
         DataSource = mdbpath,
         Provider = StringTable.CachedString39(),
-        {
-          StringTable.CachedString40(),
-          (object) jet_ver
-        },
-        {
-          StringTable.CachedString41(),
-          (object) StringTable.CachedString42()
-        },
-        {
-          StringTable.CachedString43(),
-          (object) true
-        }
+        [StringTable.CachedString40()] = (object) jet_ver,
+        [StringTable.CachedString41()] = (object) StringTable.CachedString42(),
+        [StringTable.CachedString43()] = (object) true
       }.ConnectionString;
     }
 

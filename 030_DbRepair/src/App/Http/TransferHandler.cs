@@ -7,7 +7,7 @@ namespace App.Http
 		/// <summary>
 		/// The six strings are group, section, change, before and after text, and SQL.
 		/// </summary>
-		void	OutputMessage (string group, string strSection, string strChange, string strBefore, string strAfter, string strSql);
+		void	SendFormRequest (string group, string strSection, string strChange, string strBefore, string strAfter, string strSql);
 	}
 
 
