@@ -156,7 +156,7 @@ namespace MIRENOR.App.Domain
         /// <summary>
         /// Тип или типы возникших в процессе валидации SIG ошибки.
         /// </summary>
-        public SignatureValidationErrors SignatureValidationErrors { get; set; } = SignatureValidationErrors.FileIsEmpty;
+        public SignatureValidationErrors SignatureValidationErrors { get; set; } = SignatureValidationErrors.NotSigned;
 
         /// <summary>
         /// Хэш PDF файла.

@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.CompilerServices;
-using MIRENOR.API.Entities;
 using MIRENOR.API.Models;
 
 namespace MIRENOR.API.Enums;

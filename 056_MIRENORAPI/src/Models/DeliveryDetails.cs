@@ -1,5 +1,4 @@
 using System.ComponentModel.DataAnnotations;
-using MIRENOR.API.Entities;
 using MIRENOR.API.Enums;
 
 namespace MIRENOR.API.Models;

@@ -54,13 +54,13 @@ namespace MIRENOR.API.Service
                 // The length rule follows the recipient type: 12 digits for a person and 10 for a
                 // legal entity. IsValidINN also tests the check digits, so a value of the right
                 // length with wrong digits is still flagged.
-                if (((recipientDetails.RECIPIENT_TYPE == RecipientType.Person) && recipientDetails.INN.Length != 12) || !IsValidINN(recipientDetails.INN)) validationResult = validationResult | DeliveryDetailsNoValidFields.INN;
+                if (((recipientDetails.RECIPIENT_TYPE == RecipientType.Individual) && recipientDetails.INN.Length != 12) || !IsValidINN(recipientDetails.INN)) validationResult = validationResult | DeliveryDetailsNoValidFields.INN;
                 else if (((recipientDetails.RECIPIENT_TYPE == RecipientType.LegalEntity) && recipientDetails.INN.Length != 10) || !IsValidINN(recipientDetails.INN)) validationResult = validationResult | DeliveryDetailsNoValidFields.INN;
             }
 
             // SNILS is checked only for persons, and only when it is filled in. A legal entity's
             // SNILS is never inspected here.
-            if (recipientDetails.RECIPIENT_TYPE == RecipientType.Person && !string.IsNullOrWhiteSpace(recipientDetails.SNILS) && !IsValidSnils(recipientDetails.SNILS)) validationResult = validationResult | DeliveryDetailsNoValidFields.SNILS;
+            if (recipientDetails.RECIPIENT_TYPE == RecipientType.Individual && !string.IsNullOrWhiteSpace(recipientDetails.SNILS) && !IsValidSnils(recipientDetails.SNILS)) validationResult = validationResult | DeliveryDetailsNoValidFields.SNILS;
 
             // KPP is validated only for legal entities. A KPP filled in for a person is reported
             // by GetErrorsList, not by a flag set here.
@@ -240,7 +240,7 @@ namespace MIRENOR.API.Service
 
             if (validationResult.HasFlag(DeliveryDetailsNoValidFields.KPP))
                 res.Add($"[{index}] поле {nameof(DeliveryDetails.KPP)} должно содержать цифровой код состоящий из 9 цифр, заполненный в соответствии с законодательством РФ.");
-            else if (recipientDetails.RECIPIENT_TYPE == RecipientType.Person && !string.IsNullOrWhiteSpace(recipientDetails.KPP))
+            else if (recipientDetails.RECIPIENT_TYPE == RecipientType.Individual && !string.IsNullOrWhiteSpace(recipientDetails.KPP))
                 res.Add($"[{index}] поле {nameof(DeliveryDetails.KPP)} не должно заполняться у физических лиц.");
 
             if (validationResult.HasFlag(DeliveryDetailsNoValidFields.LETTER_TITLE))

@@ -106,7 +106,7 @@ namespace MIRENOR.App.Core.License
                 return false;
             }
 
-            if (license.AmaSubscriptionFinishDate != null)
+            if (license.GartaroSubscriptionFinishDate != null)
             {
                 AlertHelper.Warning(
                     null,

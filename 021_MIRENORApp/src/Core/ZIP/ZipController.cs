@@ -1,7 +1,6 @@
 using log4net;
 using Newtonsoft.Json;
 using MIRENOR.API.Enums;
-using MIRENOR.API.Extensions;
 using MIRENOR.API.Interfaces.DigitalSignature;
 using MIRENOR.API.Models;
 using MIRENOR.API.Service;
@@ -158,11 +157,11 @@ namespace MIRENOR.App.Core.ZIP
             {
                 CreateTempArchive();
             }
-            var validationResult = ZIPArchiveValidationErrors.Success;
+            var validationResult = ZIPArchiveValidationErrors.None;
             validationResult |= ValidateZIPService.ValidateZipFileSize(TempArchiveFilePath);
             // Packed files are only checked when the size check passed, so an oversized archive
             // reports just the size error.
-            if (validationResult == ZIPArchiveValidationErrors.Success)
+            if (validationResult == ZIPArchiveValidationErrors.None)
             {
                 validationResult |= ValidateZIPService.ValidateZipPackedFiles(_extractedArchiveDir);
             }
@@ -178,21 +177,21 @@ namespace MIRENOR.App.Core.ZIP
         {
             var result = _currentZipValidationState;
             var text = new StringBuilder();
-            if (result.HasFlag(ZIPArchiveValidationErrors.ArchiveSizeError))
+            if (result.HasFlag(ZIPArchiveValidationErrors.ZIPSizeMore100MB))
                 text.AppendLine("· Размер архива превышает 100 МБ");
-            if (result.HasFlag(ZIPArchiveValidationErrors.PdfFileCountError))
+            if (result.HasFlag(ZIPArchiveValidationErrors.PDFCountMoreThan5000))
                 text.AppendLine("· Количество файлов PDF больше 5000");
-            if (result.HasFlag(ZIPArchiveValidationErrors.SigFileCountError))
+            if (result.HasFlag(ZIPArchiveValidationErrors.SIGCountMoreThan5000))
                 text.AppendLine("· Количество файлов откреплённой подписи больше 5000");
-            if(result.HasFlag(ZIPArchiveValidationErrors.MailListFileNotFound))
+            if(result.HasFlag(ZIPArchiveValidationErrors.ExcelNotExist))
                 text.AppendLine("· Файл Excel с данными об отправлениях отсутствует в архиве");
-            if (result.HasFlag(ZIPArchiveValidationErrors.MultipleMailListFiles))
+            if (result.HasFlag(ZIPArchiveValidationErrors.MultipleExcelExist))
                 text.AppendLine("· В архиве должен быть только один файл Excel с данными об отправлениях");
-            if (result.HasFlag(ZIPArchiveValidationErrors.ArchiveContainsNotMentionedInExcelFiles))
+            if (result.HasFlag(ZIPArchiveValidationErrors.HasFilesThatNotInExcel))
                 text.AppendLine("· В архиве содержатся документы, которые не указаны в файле Excel");
-            if (result.HasFlag(ZIPArchiveValidationErrors.ExcelContainsNotInArchiveFiles))
+            if (result.HasFlag(ZIPArchiveValidationErrors.HasFilesInExcelButNotInArchive))
                 text.AppendLine("· В документе Excel упоминаются имена файлов, которые отсутствуют в архиве");
-            if (result.HasFlag(ZIPArchiveValidationErrors.MoreThan5000Mails))
+            if (result.HasFlag(ZIPArchiveValidationErrors.MailsCountMoreThan5000))
                 text.AppendLine("· В документе Excel более 5000 отправлений");
 
             if(_requiredFieldErrorsIndexes == null)
@@ -206,8 +205,8 @@ namespace MIRENOR.App.Core.ZIP
 
             // Per-letter errors are hidden when the spreadsheet is missing or duplicated, since
             // row numbers would then have no single source.
-            if (!result.HasFlag(ZIPArchiveValidationErrors.MailListFileNotFound) &&
-                !result.HasFlag(ZIPArchiveValidationErrors.MultipleMailListFiles))
+            if (!result.HasFlag(ZIPArchiveValidationErrors.ExcelNotExist) &&
+                !result.HasFlag(ZIPArchiveValidationErrors.MultipleExcelExist))
             {
                 if (_requiredFieldErrorsIndexes.Any())
                 {
@@ -228,7 +227,7 @@ namespace MIRENOR.App.Core.ZIP
         {
             // An empty mail list is never valid, even when every check passed.
             if (_mailInfoWorker == null || _mailInfoWorker.Count == 0) return false;
-            return _currentZipValidationState == ZIPArchiveValidationErrors.Success &&
+            return _currentZipValidationState == ZIPArchiveValidationErrors.None &&
                    !_requiredFieldErrorsIndexes.Any() && !_validationErrorIndexes.Any();
         }
 
@@ -264,7 +263,7 @@ namespace MIRENOR.App.Core.ZIP
                     {
                         requiredFieldErrorList.Add(currentIndex);
                     }
-                    if (validationResult != DeliveryDetailsNoValidFields.Success)
+                    if (validationResult != DeliveryDetailsNoValidFields.None)
                     {
                         validationErrorList.Add(currentIndex);
                     }
@@ -285,7 +284,7 @@ namespace MIRENOR.App.Core.ZIP
             {
                 var mailInfoList = _mailInfoWorker.GetYieldItem();
                 var currentIndex = 0;
-                var defaultSignError = SignatureValidationErrors.Success;
+                var defaultSignError = SignatureValidationErrors.None;
                 foreach (var mailInfo in mailInfoList)
                 {
                     currentIndex++;
@@ -297,7 +296,7 @@ namespace MIRENOR.App.Core.ZIP
                     {
                         requiredFieldErrorList.Add(currentIndex);
                     }
-                    if (validationResult != DeliveryDetailsNoValidFields.Success)
+                    if (validationResult != DeliveryDetailsNoValidFields.None)
                     {
                         validationErrorList.Add(currentIndex);
                     }
@@ -313,13 +312,13 @@ namespace MIRENOR.App.Core.ZIP
         private bool IsFilledRequiredFields(DeliveryDetailsNoValidFields ddv)
         {
             // An over-long file name is grouped with the missing required fields.
-            if (ddv.HasFlag(DeliveryDetailsNoValidFields.FileNameIsExceededLength)) return false;
-            if (ddv.HasFlag(DeliveryDetailsNoValidFields.EmptyAddressee)) return false;
-            if (ddv.HasFlag(DeliveryDetailsNoValidFields.EmptyRecepientAddress)) return false;
-            if (ddv.HasFlag(DeliveryDetailsNoValidFields.EmptyRecepientFIOName)) return false;
-            if (ddv.HasFlag(DeliveryDetailsNoValidFields.EmptyMailId)) return false;
-            if (ddv.HasFlag(DeliveryDetailsNoValidFields.EmptyEntityCategory)) return false;
-            if (ddv.HasFlag(DeliveryDetailsNoValidFields.EmptySenderAddress)) return false;
+            if (ddv.HasFlag(DeliveryDetailsNoValidFields.FILE_NAME)) return false;
+            if (ddv.HasFlag(DeliveryDetailsNoValidFields.RECIPIENT_TYPE)) return false;
+            if (ddv.HasFlag(DeliveryDetailsNoValidFields.ADDRESSLINE_TO)) return false;
+            if (ddv.HasFlag(DeliveryDetailsNoValidFields.RECIPIENT)) return false;
+            if (ddv.HasFlag(DeliveryDetailsNoValidFields.LETTER_REG_NUMBER)) return false;
+            if (ddv.HasFlag(DeliveryDetailsNoValidFields.MAILCATEGORY)) return false;
+            if (ddv.HasFlag(DeliveryDetailsNoValidFields.ADDRESSLINE_RETURN)) return false;
             return true;
         }
 
@@ -362,43 +361,43 @@ namespace MIRENOR.App.Core.ZIP
             {
                 errorText.AppendLine("  · Документ не подписан");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.FileNameIsExceededLength))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.FILE_NAME))
             {
                 errorText.AppendLine("  · Название файла более 50 символов");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.EmptyAddressee))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.RECIPIENT_TYPE))
             {
                 errorText.AppendLine("  · Не указан получатель");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.EmptyRecepientAddress))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.ADDRESSLINE_TO))
             {
                 errorText.AppendLine("  · Не указан адрес получателя");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.EmptyEntityCategory))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.MAILCATEGORY))
             {
                 errorText.AppendLine("  · Не указана категория письма");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.EmptySenderAddress))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.ADDRESSLINE_RETURN))
             {
                 errorText.AppendLine("  · Не указан адрес отправителя");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.EmptyMailId))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.LETTER_REG_NUMBER))
             {
                 errorText.AppendLine("  · Не указан номер письма");
             }
-            if (pdfUnvalidProps.HasFlag(PDFValidationErrors.NotFound))
+            if (pdfUnvalidProps.HasFlag(PDFValidationErrors.PDFNotExist))
             {
                 errorText.AppendLine("  · PDF не найден");
             }
-            if (pdfUnvalidProps.HasFlag(PDFValidationErrors.SizeExceeded))
+            if (pdfUnvalidProps.HasFlag(PDFValidationErrors.PDFSizeMoreFiveMB))
             {
                 errorText.AppendLine("  · Файл PDF превышает допустимый размер (5МБ)");
             }
-            if (pdfUnvalidProps.HasFlag(PDFValidationErrors.MoreThan5Pages))
+            if (pdfUnvalidProps.HasFlag(PDFValidationErrors.PDFPagesNumMoreFive))
             {
                 errorText.AppendLine("  · Файл PDF содержит больше 5 страниц");
             }
-            if (signUnvalidProps.HasFlag(SignatureValidationErrors.FileSizeExceeded))
+            if (signUnvalidProps.HasFlag(SignatureValidationErrors.SIGMoreThan1MB))
             {
                 // The real extension (.P7S or .SIG) is shown when the file exists; otherwise .SIG
                 // is reported.
@@ -412,19 +411,19 @@ namespace MIRENOR.App.Core.ZIP
             }
             // The missing-INN message for a registered letter to an organisation replaces the
             // generic incorrect-INN message, so only one of the two is shown.
-            if (mailInfo.MailCategory == MailCategory.Заказное && !mailInfo.RecepientIsPerson && string.IsNullOrEmpty(mailInfo.INN))
+            if (mailInfo.MailCategory == MailCategory.Registered && !mailInfo.RecepientIsPerson && string.IsNullOrEmpty(mailInfo.INN))
             {
                 errorText.AppendLine("  · ИНН должен быть указан, если получатель - юридическое лицо");
             }
-            else if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.IncorrectINN))
+            else if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.INN))
             {
                 errorText.AppendLine("  · ИНН получателя введён некорректно");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.IncorrectKPP))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.KPP))
             {
                 errorText.AppendLine("  · КПП получателя введён некорректно");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.IncorrectSNILS))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.SNILS))
             {
                 errorText.AppendLine("  · СНИЛС получателя введён некорректно");
             }
@@ -432,23 +431,23 @@ namespace MIRENOR.App.Core.ZIP
             {
                 errorText.AppendLine("  · Название письма превышает допустимый размер");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.IncorrectNotificationOfDeliveryComment))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.SENDERCOMMENT))
             {
                 errorText.AppendLine("  · Комментарий для бланка о вручении превышает допустимый размер");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.IncorrectAdditionalInfoAddressBlock))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.ADDITIONAL_INFO))
             {
                 errorText.AppendLine("  · Дополнительная информация адресного блока превышает допустимый размер");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.IncorrectComment103))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.LETTER_COMMENT))
             {
                 errorText.AppendLine("  · Комментарий в ф. 103 для отправлений с типом заказное превышает допустимый размер");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.IncorrectMDoveritStorePlace))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.M4D_REFERENCE))
             {
                 errorText.AppendLine("  · Место хранения машиночитаемой доверенности превышает допустимый размер");
             }
-            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.IncorrectMDoverit))
+            if (unvalidProps.HasFlag(DeliveryDetailsNoValidFields.M4D_INFO))
             {
                 errorText.AppendLine("  · Информация о машиночитаемой доверенности превышает допустимый размер");
             }

@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using log4net;
 using Newtonsoft.Json;
 using MIRENOR.API.Enums;
-using MIRENOR.App.Controllers;
 using MIRENOR.App.Helpers;
 
 namespace MIRENOR.App.Forms.MailList

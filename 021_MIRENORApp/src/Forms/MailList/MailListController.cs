@@ -2,7 +2,6 @@ using log4net;
 using Newtonsoft.Json;
 using MIRENOR.API.Enums;
 using MIRENOR.API.Models;
-using MIRENOR.App.Core;
 using MIRENOR.App.Core.Certificates;
 using MIRENOR.App.Core.FileCache;
 using MIRENOR.App.Core.RAMS;
@@ -246,7 +245,7 @@ namespace MIRENOR.App.Forms.MailList
                         {
                             // This flag is raised here so that WriteError shows the Excel format
                             // message.
-                            _currentZipValidationErrors |= ZIPArchiveValidationErrors.ExcelIncorrectFormat;
+                            _currentZipValidationErrors |= ZIPArchiveValidationErrors.ExcelIncorrectOrEmpty;
                         }
                     }
                 }
@@ -305,10 +304,10 @@ namespace MIRENOR.App.Forms.MailList
         /// <returns></returns>
         private bool CanExtractZip(ZIPArchiveValidationErrors zipValidationErrors)
         {
-            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ZipArchiveFileTooLarge))
+            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ZIPSizeMore100MB))
                 return false;
 
-            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ZIPArchiveContainsDuplicateFileName))
+            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.DuplicateNameFiles))
                 return false;
 
             return true;
@@ -321,19 +320,19 @@ namespace MIRENOR.App.Forms.MailList
         /// <returns></returns>
         private bool CanWorkWithZip(ZIPArchiveValidationErrors zipValidationErrors)
         {
-            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.FileNotFound))
+            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ZIPNotExist))
                 return false;
 
-            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ExcelNotFound))
+            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ExcelNotExist))
                 return false;
 
-            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.SeveralExcelFiles))
+            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.MultipleExcelExist))
                 return false;
 
-            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ZipArchiveFileTooLarge))
+            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ZIPSizeMore100MB))
                 return false;
 
-            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ZIPArchiveContainsDuplicateFileName))
+            if (zipValidationErrors.HasFlag(ZIPArchiveValidationErrors.DuplicateNameFiles))
                 return false;
 
             return true;
@@ -347,8 +346,8 @@ namespace MIRENOR.App.Forms.MailList
 
             var excelIncorrect =
                     _mailInfoWorker.Count == 0 &&
-                    (_currentZipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ExcelReadError) ||
-                    _currentZipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ExcelMissingFields));
+                    (_currentZipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ExcelIncorrectOrEmpty) ||
+                    _currentZipValidationErrors.HasFlag(ZIPArchiveValidationErrors.ExcelIncorrectOrEmpty));
 
             // Rows that were read but all have empty file names still count as an incorrect Excel
             // list: nothing in it refers to a letter.
@@ -377,17 +376,17 @@ namespace MIRENOR.App.Forms.MailList
 
             message.AppendLine("Архив не будет открыт по одной или нескольким причинам:");
 
-            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.FileNotFound))
+            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.ZIPNotExist))
                 errors.Add("Файл архива по указанному пути не найден");
-            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.ExcelNotFound))
+            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.ExcelNotExist))
                 errors.Add("Файл Excel с данными об отправлениях отсутствует в архиве");
-            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.SeveralExcelFiles))
+            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.MultipleExcelExist))
                 errors.Add("В архиве найдено несколько файлов Excel, а для правильной работы программы, в архиве должен быть один файл Excel с данными об отправлениях в формате описанном на сайте Почты России");
-            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.ZipArchiveFileTooLarge))
+            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.ZIPSizeMore100MB))
                 errors.Add("Файл архива более 100мб не поддерживается сервисом \"Отправка\" Почты России");
-            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.ExcelIncorrectFormat))
+            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.ExcelIncorrectOrEmpty))
                 errors.Add("Файл Excel с данными об отправлениях либо пустой либо не соответствует формату Почты России");
-            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.ZIPArchiveContainsDuplicateFileName))
+            if (zipErrors.HasFlag(ZIPArchiveValidationErrors.DuplicateNameFiles))
                 errors.Add("В архиве содержатся файлы с одинаковыми названиями");
 
             for (Int32 i = 0; i < errors.Count; i++)

@@ -421,7 +421,7 @@ namespace MIRENOR.App.Forms.MailProps
             // The chosen file is checked against the PDF before anything is replaced, so a
             // rejected signature never overwrites the existing one.
             var sigSelectedFileErrors = ValidateService.ValidateSignature(pdfFilePath, newSigFile);
-            if (sigSelectedFileErrors != SignatureValidationErrors.NONE)
+            if (sigSelectedFileErrors != SignatureValidationErrors.None)
             {
                 // Построитель сообщения о том что файл подписи проходит валидацию.
                 string sigSelectedFileErrorMessage = GetSignatureValidationErrors(sigSelectedFileErrors);
@@ -474,7 +474,7 @@ namespace MIRENOR.App.Forms.MailProps
         {
             mailInfo.Certificate = null;
             mailInfo.SigHash = null;
-            mailInfo.SignatureValidationErrors = SignatureValidationErrors.SIGNATURE_FILE_DO_NOT_EXIST;
+            mailInfo.SignatureValidationErrors = SignatureValidationErrors.NotSigned;
         }
 
         /// <summary>
@@ -565,24 +565,24 @@ namespace MIRENOR.App.Forms.MailProps
         /// </summary>
         private string GetSignatureValidationErrors(SignatureValidationErrors sigErrors)
         {
-            if (sigErrors == SignatureValidationErrors.NONE)
+            if (sigErrors == SignatureValidationErrors.None)
                 return string.Empty;
 
             var sigErrorsList = new List<string>();
 
-            if (sigErrors.HasFlag(SignatureValidationErrors.SIZE_OF_SIGNED_DOCUMENT_MORE_5MB))
+            if (sigErrors.HasFlag(SignatureValidationErrors.PDFMoreThan5MB))
                 sigErrorsList.Add("  - Размер подписанного документа превышает 5МБ");
 
-            if (sigErrors.HasFlag(SignatureValidationErrors.SIZE_OF_SIGNATURE_FILE_MORE_1MB))
+            if (sigErrors.HasFlag(SignatureValidationErrors.SIGMoreThan1MB))
                 sigErrorsList.Add("  - Размер файла ЭЦП превышает 1МБ");
 
-            if (sigErrors.HasFlag(SignatureValidationErrors.SIGNATURE_FILE_IS_INVALID))
+            if (sigErrors.HasFlag(SignatureValidationErrors.MaliciousSigner))
                 sigErrorsList.Add("  - Файл подписи не соответствует документу");
 
-            if (sigErrors.HasFlag(SignatureValidationErrors.CERTIFICATE_CHAIN_EXPIRED))
+            if (sigErrors.HasFlag(SignatureValidationErrors.NotValidCertificateDate))
                 sigErrorsList.Add("  - Срок действия одного или нескольких сертификатов из цепочки истёк");
 
-            if (sigErrors.HasFlag(SignatureValidationErrors.SIGNATURE_FILE_DO_NOT_EXIST))
+            if (sigErrors.HasFlag(SignatureValidationErrors.NotSigned))
                 sigErrorsList.Add("  - Документ не подписан");
 
             System.Text.StringBuilder sigErrorMessageBuilder = new System.Text.StringBuilder();

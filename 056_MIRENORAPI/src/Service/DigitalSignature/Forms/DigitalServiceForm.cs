@@ -8,7 +8,6 @@ using System.Windows.Forms;
 using log4net;
 using Microsoft.Web.WebView2.Core;
 using Newtonsoft.Json;
-using MIRENOR.API.Service.WebForms;
 
 namespace MIRENOR.API.Service.DigitalSignature.Forms;
 
