@@ -197,10 +197,10 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 					try
 					{
 						// 1. Меняем статус на InProgress
-						if (task.TaskCurrentStatus != TaskCurrentStatusType.InProgress)
+						if (task.TaskCurrentStatus != TaskCurrentStatusType.Executing)
 						{
-							task.AddTaskDetail($"Обновление статуса задачи: {GetStatusText(TaskCurrentStatusType.InProgress)}");
-							UpdateTaskStatusAndUpdateDate(task, TaskCurrentStatusType.InProgress);
+							task.AddTaskDetail($"Обновление статуса задачи: {GetStatusText(TaskCurrentStatusType.Executing)}");
+							UpdateTaskStatusAndUpdateDate(task, TaskCurrentStatusType.Executing);
 						}
 
 						// Проверяем токен перед долгими асинхронными работами
@@ -209,14 +209,14 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 
 						switch (task.TaskOperationType)
 						{
-							case TaskOperationType.AUReportGeneration:
+							case TaskOperationType.GenerationReportAU:
 								{
 									Logs<BackgroundRunner>.LogInfo("Запущена генерация отчётов АУ", System.ConsoleColor.Black);
 									mainController.DoGenerationReportAU(task, ct);
 									break;
 								}
 
-							case TaskOperationType.ArbitrationMessage:
+							case TaskOperationType.SendingReportToCreditorsViaEmail:
 								{
 									Logs<BackgroundRunner>.LogInfo("Запущена отправка кредиторам по электронной почте", System.ConsoleColor.Black);
 									mainController.DoSendingReportToCreditorsViaEmail(task, ct);
@@ -228,8 +228,8 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 							return;
 
 						// 2. Меняем статус на Finished
-						task.AddTaskDetail($"Обновление статуса задачи: {GetStatusText(TaskCurrentStatusType.Finished)}");
-						UpdateTaskStatusAndUpdateDate(task, TaskCurrentStatusType.Finished);
+						task.AddTaskDetail($"Обновление статуса задачи: {GetStatusText(TaskCurrentStatusType.Completed)}");
+						UpdateTaskStatusAndUpdateDate(task, TaskCurrentStatusType.Completed);
 						Logs<BackgroundRunner>.LogInfo("Задача успешно выполнена", System.ConsoleColor.Green);
 					}
 					catch (BackgroundTasksAllSkippedException ex)
@@ -285,11 +285,11 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 		{
 			switch (establishedStatus)
 			{
-				case TaskCurrentStatusType.Wait: return "Ожидает";
-				case TaskCurrentStatusType.InProgress: return "Выполняется";
+				case TaskCurrentStatusType.Waiting: return "Ожидает";
+				case TaskCurrentStatusType.Executing: return "Выполняется";
 				case TaskCurrentStatusType.Pause: return "Пауза";
-				case TaskCurrentStatusType.Cancel: return "Отмена";
-				case TaskCurrentStatusType.Finished: return "Выполнен";
+				case TaskCurrentStatusType.Canceled: return "Отмена";
+				case TaskCurrentStatusType.Completed: return "Выполнен";
 				case TaskCurrentStatusType.Error: return "Ошибка";
 				default: return string.Empty;
 			}
@@ -305,7 +305,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 			{
 				info.TaskCurrentStatus = status;
 				info.TaskDateLastUpdate = DateTime.Now;
-				if(status == TaskCurrentStatusType.Finished)
+				if(status == TaskCurrentStatusType.Completed)
 				{
 					// The finish date reuses the same timestamp, so the finish date and last
 					// update match exactly.
@@ -319,7 +319,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 			}
 			finally
 			{
-				SendJsonEvent?.Invoke(BackgroundTasksPipeEventType.SendTaskCurrentStatus, info);
+				SendJsonEvent?.Invoke(BackgroundTasksPipeEventType.UpdateViewForNewData, info);
 			}
 		}
 

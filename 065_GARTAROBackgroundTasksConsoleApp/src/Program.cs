@@ -72,7 +72,8 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 			Logs<Program>.LogWarn("Запущена консоль для фоновой обработки задач");
 
 			_handler = new ConsoleCtrlDelegate(ConsoleCtrlCheck);
-			SetConsoleCtrlHandler(_handler, true);
+			// kernel32 exists only on Windows; elsewhere ProcessExit below does the cleanup.
+			try { SetConsoleCtrlHandler(_handler, true); } catch (Exception ex) when (ex is DllNotFoundException || ex is EntryPointNotFoundException) { }
 
 			// Страховка для случаев, когда процесс завершается не через системную кнопку
 			AppDomain.CurrentDomain.ProcessExit += (s, e) => Cleanup();
@@ -324,12 +325,12 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 				// until the workers have stopped.
 				switch (commonMessage.EventType)
 				{
-					case BackgroundTasksPipeEventType.ParentExit:
+					case BackgroundTasksPipeEventType.Shutdown:
 						// Вызываем метод очистки
 						Cleanup();
 						break;
 					
-					case BackgroundTasksPipeEventType.DoBackgroundRunner:
+					case BackgroundTasksPipeEventType.RunTasksWorker:
 						{
 							Logs<Program>.LogInfo("Запуск фоновых процессов.", System.ConsoleColor.Green);
 							
@@ -338,13 +339,13 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 							break;
 						}
 
-					case BackgroundTasksPipeEventType.StopBackgroundRunner:
+					case BackgroundTasksPipeEventType.StopTasksWorker:
 						Logs<Program>.LogInfo("Остановка фоновых процессов.", System.ConsoleColor.Red);
 						
 						StopBackgroundRunner();
 						break;
 					
-					case BackgroundTasksPipeEventType.Error:
+					case BackgroundTasksPipeEventType.ErrorOccurred:
 						Console.Error.WriteLine(rawJson);
 						break;
 				}

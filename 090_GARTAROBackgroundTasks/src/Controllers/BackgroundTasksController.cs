@@ -50,8 +50,8 @@ namespace GARTARO.BackgroundTasks.Controllers
                 Id = Guid.NewGuid(),
                 AuthorId = authorId,
                 TaskDateStart = DateTime.Now,
-                TaskCurrentStatus = TaskCurrentStatusType.New,
-                TaskOperationType = TaskOperationType.ExtractReportAUAutoDAU,
+                TaskCurrentStatus = TaskCurrentStatusType.Waiting,
+                TaskOperationType = TaskOperationType.GenerationReportAUV2,
                 TaskOperationJson = JsonConvert.SerializeObject(generationReportAU),
                 TaskPlannedCompletionTime = generationReportAU.ManagerProcedures.Count * 5
             };
@@ -72,7 +72,7 @@ namespace GARTARO.BackgroundTasks.Controllers
                 Id = Guid.NewGuid(),
                 AuthorId = authorId,
                 TaskDateStart = DateTime.Now,
-                TaskCurrentStatus = TaskCurrentStatusType.New,
+                TaskCurrentStatus = TaskCurrentStatusType.Waiting,
                 TaskOperationType = taskOperationType,
                 TaskOperationJson = JsonConvert.SerializeObject(generationReportAU),
                 TaskPlannedCompletionTime = generationReportAU.ManagerProcedures.Count * 5
@@ -108,7 +108,7 @@ namespace GARTARO.BackgroundTasks.Controllers
             var result = new ManagerProcedureInfo()
             {
                 ManProcId = report.ManProcId,
-                GenerationReportStatus = GenerationReportStatusType.New
+                GenerationReportStatus = GenerationReportStatusType.None
             };
 
             // With no stored manager info, only the id is kept and ShortName stays unset, so this
@@ -163,8 +163,8 @@ namespace GARTARO.BackgroundTasks.Controllers
             // leave TaskParamTextDisplay unset.
             switch (backgroundTasksInfo.TaskOperationType)
             {
-                case TaskOperationType.ExtractReportAU:
-                case TaskOperationType.ExtractReportAUAutoDAU:
+                case TaskOperationType.GenerationReportAU:
+                case TaskOperationType.GenerationReportAUV2:
                     var generationReportAU = JsonConvert.DeserializeObject<GenerationReportAU>(backgroundTasksInfo.TaskOperationJson);
 
                     result.TaskParamTextDisplay = GetTaskParamTextDisplay(generationReportAU.ManagerProcedures);

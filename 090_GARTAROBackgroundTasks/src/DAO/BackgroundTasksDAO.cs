@@ -139,9 +139,9 @@ UPDATE {0}
 SET task_current_status = @task_current_status, task_date_last_update = @task_date_last_update 
 WHERE task_current_status = @where_current_status", TABLE_NAME);
 
-                        DBCommandsHelper.AddParameterWithValue(cmd, "@task_current_status", DbType.Int16, (short)TaskCurrentStatusType.StatusWaiting);
+                        DBCommandsHelper.AddParameterWithValue(cmd, "@task_current_status", DbType.Int16, (short)TaskCurrentStatusType.Waiting);
                         DBCommandsHelper.AddParameterWithValue(cmd, "@task_date_last_update", DbType.DateTime, DateTime.Now);
-                        DBCommandsHelper.AddParameterWithValue(cmd, "@where_current_status", DbType.Int16, (short)TaskCurrentStatusType.Running);
+                        DBCommandsHelper.AddParameterWithValue(cmd, "@where_current_status", DbType.Int16, (short)TaskCurrentStatusType.Executing);
 
                         cmd.ExecuteNonQuery();
                     }
@@ -320,7 +320,7 @@ WHERE {1} author_id = @author_id
             var sb = new StringBuilder();
 
             // NoOperation means no filter on the operation type.
-            if (query.FilterModel.TaskNameFilter != TaskOperationType.NoOperation)
+            if (query.FilterModel.TaskNameFilter != TaskOperationType.None)
             {
                 sb.AppendWithAnd("task_operation_type = @task_operation_type");
                 DBCommandsHelper.AddParameterWithValue(cmd, "@task_operation_type", DbType.Int16, (short)query.FilterModel.TaskNameFilter);
@@ -378,8 +378,8 @@ FROM (SELECT *
 )",
                 limit, // {0}
                 TABLE_NAME, // {1}
-                (int)TaskCurrentStatusType.Running, // {2}
-                (int)TaskCurrentStatusType.StatusWaiting, // {3}
+                (int)TaskCurrentStatusType.Executing, // {2}
+                (int)TaskCurrentStatusType.Waiting, // {3}
                 GetOrderByTaskCurrentStatusForRunText(), // {4}
                 ORDER_BY_TASK_DATE_START // {5}
                 );
@@ -394,8 +394,8 @@ ORDER BY {3}, {4}
 LIMIT {5}
 ",
                 TABLE_NAME, // {0}
-                (int)TaskCurrentStatusType.Running, // {1}
-                (int)TaskCurrentStatusType.StatusWaiting, // {2}
+                (int)TaskCurrentStatusType.Executing, // {1}
+                (int)TaskCurrentStatusType.Waiting, // {2}
                 GetOrderByTaskCurrentStatusForRunText(), // {3}
                 ORDER_BY_TASK_DATE_START, // {4}
                 limit //{5}
@@ -605,12 +605,12 @@ task_current_status = {3}, 4,
 task_current_status = {4}, 5,
 task_current_status = {5}, 6,
 True, 7)",
-(int)TaskCurrentStatusType.Running, // {0}
-(int)TaskCurrentStatusType.StatusWaiting, // {1}
-(int)TaskCurrentStatusType.StatusDone, // {2}
-(int)TaskCurrentStatusType.StatusError, // {3}
-(int)TaskCurrentStatusType.StatusPostponed, // {4}
-(int)TaskCurrentStatusType.StatusCancelled // {5}
+(int)TaskCurrentStatusType.Executing, // {0}
+(int)TaskCurrentStatusType.Waiting, // {1}
+(int)TaskCurrentStatusType.Completed, // {2}
+(int)TaskCurrentStatusType.Error, // {3}
+(int)TaskCurrentStatusType.Pause, // {4}
+(int)TaskCurrentStatusType.Canceled // {5}
 );
             }
 
@@ -623,12 +623,12 @@ True, 7)",
     WHEN {5} THEN 6
     ELSE 7
 END",
-                (int)TaskCurrentStatusType.Running, // {0}
-                (int)TaskCurrentStatusType.StatusWaiting, // {1}
-                (int)TaskCurrentStatusType.StatusDone, // {2}
-                (int)TaskCurrentStatusType.StatusError, // {3}
-                (int)TaskCurrentStatusType.StatusPostponed, // {4}
-                (int)TaskCurrentStatusType.StatusCancelled // {5}
+                (int)TaskCurrentStatusType.Executing, // {0}
+                (int)TaskCurrentStatusType.Waiting, // {1}
+                (int)TaskCurrentStatusType.Completed, // {2}
+                (int)TaskCurrentStatusType.Error, // {3}
+                (int)TaskCurrentStatusType.Pause, // {4}
+                (int)TaskCurrentStatusType.Canceled // {5}
                 );
         }
 
@@ -643,8 +643,8 @@ END",
 task_current_status = {0}, 1,
 task_current_status = {1}, 2,
 True, 3)",
-                (int)TaskCurrentStatusType.Running, // {0}
-                (int)TaskCurrentStatusType.StatusWaiting // {1}
+                (int)TaskCurrentStatusType.Executing, // {0}
+                (int)TaskCurrentStatusType.Waiting // {1}
                 );
             }
 
@@ -653,8 +653,8 @@ True, 3)",
     WHEN {1} THEN 2
     ELSE 3
 END",
-                (int)TaskCurrentStatusType.Running, // {0}
-                (int)TaskCurrentStatusType.StatusWaiting // {1}
+                (int)TaskCurrentStatusType.Executing, // {0}
+                (int)TaskCurrentStatusType.Waiting // {1}
                 );
         }
     }

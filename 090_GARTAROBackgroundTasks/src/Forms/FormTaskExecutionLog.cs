@@ -39,9 +39,9 @@ namespace GARTARO.BackgroundTasks.Forms
             // trailing space.
             switch (_backgroundTasksInfo.TaskOperationType)
             {
-                case TaskOperationType.AuGeneration:
+                case TaskOperationType.GenerationReportAU:
                     return "Генерация отчетов";
-                case TaskOperationType.AuSending:
+                case TaskOperationType.SendingReportToCreditorsViaEmail:
                     return "Отправка отчетов";
                 default:
                     return string.Empty;

@@ -66,14 +66,14 @@ namespace GARTARO.BackgroundTasks.Tabs
 
             if (backgroudTasksInfo.TaskCurrentStatus == TaskCurrentStatusType.Completed
                 || backgroudTasksInfo.TaskCurrentStatus == TaskCurrentStatusType.Error
-                || backgroudTasksInfo.TaskCurrentStatus == TaskCurrentStatusType.Cancel)
+                || backgroudTasksInfo.TaskCurrentStatus == TaskCurrentStatusType.Canceled)
             {
                 return null;
             }
 
             // This runs before this task's own status is set and saved, so the InWork written
             // below is not reset along with the other running tasks.
-            if (establishedStatus == TaskCurrentStatusType.InWork)
+            if (establishedStatus == TaskCurrentStatusType.Executing)
             {
                 BackgroundTasksDAO.SetWaitingOnAllRunningTasks();
             }
@@ -97,9 +97,9 @@ namespace GARTARO.BackgroundTasks.Tabs
             {
                 case TaskCurrentStatusType.None:
                     return string.Empty;
-                case TaskCurrentStatusType.InNum:
+                case TaskCurrentStatusType.Waiting:
                     return "Ожидает";
-                case TaskCurrentStatusType.InWork:
+                case TaskCurrentStatusType.Executing:
                     return "Выполняется";
                 case TaskCurrentStatusType.Completed:
                     return string.Empty;
@@ -107,7 +107,7 @@ namespace GARTARO.BackgroundTasks.Tabs
                     return "Пауза";
                 case TaskCurrentStatusType.Error:
                     return string.Empty;
-                case TaskCurrentStatusType.Cancel:
+                case TaskCurrentStatusType.Canceled:
                     return "Отмена";
                 default:
                     return string.Empty;
@@ -152,14 +152,14 @@ namespace GARTARO.BackgroundTasks.Tabs
 
                 // For every status except InNum, the worker is stopped before the update and
                 // restarted after it, so the status is written while the worker is not running.
-                if (establishedStatus != TaskCurrentStatusType.InNum)
+                if (establishedStatus != TaskCurrentStatusType.Waiting)
                 {
                     _bridge.StopTasksWorker();
                 }
 
                 var info = UpdateTasksStatusById(id, establishedStatus);
 
-                if (establishedStatus != TaskCurrentStatusType.InNum)
+                if (establishedStatus != TaskCurrentStatusType.Waiting)
                 {
                     _bridge.RunTasksWorker();
                 }

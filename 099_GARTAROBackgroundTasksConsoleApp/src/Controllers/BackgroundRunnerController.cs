@@ -28,7 +28,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
 
         private static bool CheckIsNotComplited(ManagerProcedureInfo info)
         {
-            return !CheckByStatus(info.GenerationReportStatus, GenerationReportStatusType.Complited);
+            return !CheckByStatus(info.GenerationReportStatus, GenerationReportStatusType.Completed);
         }
 
         private static bool CheckByStatus(GenerationReportStatusType statusType, params GenerationReportStatusType[] values)
@@ -56,7 +56,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
             var generationReports =
                 reportList
                 .ManagerProcedures
-                .Where(x => x.Value.GenerationReportStatus == GenerationReportStatusType.NotComplited)
+                .Where(x => x.Value.GenerationReportStatus == GenerationReportStatusType.None)
                 .ToDictionary(x => x.Key, x => x.Value);
 
             backgroundTasksInfo.AddTaskDetail($"Запуск фонового формирования отчетов АУ для {generationReports.Count} процедур");
@@ -95,7 +95,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
             var reportsToSend =
                 reportList
                 .ManagerProcedures
-                .Where(x => x.Value.GenerationReportStatus == GenerationReportStatusType.NotComplited)
+                .Where(x => x.Value.GenerationReportStatus == GenerationReportStatusType.None)
                 .ToDictionary(x => x.Key, x => x.Value);
             backgroundTasksInfo.AddTaskDetail($"Запуск фоновой отправки отчетов АУ {reportsToSend.Count} процедур");
 
@@ -180,7 +180,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                     // marked Empty rather than Error and does not count toward success.
                     if (generationReport?.ReportModel == null)
                     {
-                        reportList.ManagerProcedures[item.Key].GenerationReportStatus = GenerationReportStatusType.Empty;
+                        reportList.ManagerProcedures[item.Key].GenerationReportStatus = GenerationReportStatusType.Missed;
                         DeleteByStatus(massReportDAO, item.Key, currentQuarter.EndDate, backgroundTasksInfo);
                         return;
                     }
@@ -299,7 +299,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                     backgroundTasksInfo.AddTaskDetail("Обновление статуса отчета в БД: «На редактировании»");
                     operation.CatchAction(generationReport, ReportStatus.OnPreparation, backgroundTasksInfo.AuthorId);
 
-                    reportList.ManagerProcedures[item.Key].GenerationReportStatus = GenerationReportStatusType.Complited;
+                    reportList.ManagerProcedures[item.Key].GenerationReportStatus = GenerationReportStatusType.Completed;
 
                     backgroundTasksInfo
                         .AddTaskDetail("Отчёт по процедуре " +
@@ -333,7 +333,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                     // it; a cancelled item is saved only if it already reached Complited, so a
                     // restart can pick up the remaining NotComplited entries without recording a
                     // half-done state.
-                    if (!ct.IsCancellationRequested || reportList.ManagerProcedures[item.Key].GenerationReportStatus == GenerationReportStatusType.Complited)
+                    if (!ct.IsCancellationRequested || reportList.ManagerProcedures[item.Key].GenerationReportStatus == GenerationReportStatusType.Completed)
                     {
                         backgroundTasksInfo.TaskOperationJson = JsonConvert.SerializeObject(reportList);
                         backgroundTasksInfo.TaskDateLastUpdate = DateTime.Now;
@@ -409,7 +409,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                 // The new status is saved through a separate connection before the entry is marked
                 // Complited, so a save failure leaves it in Error.
                 CreateOrUpdate(reportInfo, backgroundTasksInfo.AuthorId);
-                reportList.ManagerProcedures[item.Key].GenerationReportStatus = GenerationReportStatusType.Complited;
+                reportList.ManagerProcedures[item.Key].GenerationReportStatus = GenerationReportStatusType.Completed;
 
                 Logs<BackgroundRunnerController>.LogInfo(
                  "Отчёт успешно отправлен кредиторам", ConsoleColor.Black);
@@ -433,7 +433,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
             {
                 // Same persistence rule as generation: after cancellation, progress is written
                 // only when this procedure finished, and the background mark is cleared only then.
-                if (!ct.IsCancellationRequested || reportList.ManagerProcedures[item.Key].GenerationReportStatus == GenerationReportStatusType.Complited)
+                if (!ct.IsCancellationRequested || reportList.ManagerProcedures[item.Key].GenerationReportStatus == GenerationReportStatusType.Completed)
                 {
                     backgroundTasksInfo.TaskOperationJson = JsonConvert.SerializeObject(reportList);
                     backgroundTasksInfo.TaskDateLastUpdate = DateTime.Now;
@@ -528,7 +528,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
         /// </summary>
         private void UpdateView(BackgroundTasksInfo info)
         {
-            SendJsonEvent?.Invoke(BackgroundTasksPipeEventType.BackgroundTasksHasBeenUpdated, info);
+            SendJsonEvent?.Invoke(BackgroundTasksPipeEventType.UpdateViewForNewData, info);
         }
     }
 }

@@ -102,12 +102,12 @@ namespace GARTARO.Data.CS.BackgroundTasks
         public static void RunTasksWorker()
         {
             // This throws a NullReferenceException if called when Instance is null.
-            DoSendCommand(BackgroundTasksPipeEventType.RunWorker, Instance._info);
+            DoSendCommand(BackgroundTasksPipeEventType.RunTasksWorker, Instance._info);
         }
 
         public static void StopTasksWorker()
         {
-            DoSendCommand(BackgroundTasksPipeEventType.StopWorker, null);
+            DoSendCommand(BackgroundTasksPipeEventType.StopTasksWorker, null);
         }
 
         public void StartBackgroundTasks(TasksWorkerInfo info, IBackgroundProcessManagerBridge bridge)
@@ -215,7 +215,7 @@ namespace GARTARO.Data.CS.BackgroundTasks
 
                 switch (response.EventType)
                 {
-                    case BackgroundTasksPipeEventType.UpdateInfo:
+                    case BackgroundTasksPipeEventType.UpdateViewForNewData:
                     {
                         var receivedData = JsonConvert.DeserializeObject<BackgroundTasksInfo>(response.JsonPayload);
                         _bridge.UpdateViewForNewData(receivedData);
