@@ -1,0 +1,37 @@
+-- PostgreSQL schema of the program's database, in its plainest form: the tables the code reads
+-- and writes, with the fixed reference rows whose ids DBCommon.GetGuid returns (the enum value is
+-- the first group of the id). Create an empty database and run this file in it:
+--   createdb ama && psql -d ama -v ON_ERROR_STOP=1 -f OBVEVO.Data/src/Schema/ama-pg.sql
+-- Each part of the data layer adds its tables as a section of its own, below the last one.
+
+-- ===== System =====================================================================
+-- Key/value settings of the database. VERSION is the database version the program checks
+-- (DBCommon.GetDBMasterVersion): a database made from this file is current.
+CREATE TABLE SystemTable (
+    Key   varchar(50) PRIMARY KEY,
+    Value text
+);
+INSERT INTO SystemTable (Key, Value) VALUES ('VERSION', '6.200.1');
+
+-- ===== Reference: procedure types (DBCommon.ManagerProcedureType) ====================
+-- System rows have no parent; a user-defined procedure (custom) points at its system type.
+CREATE TABLE ProcedureList (
+    procedure_id uuid PRIMARY KEY,
+    name         varchar(255),
+    shortname    varchar(50),
+    readablename varchar(255),
+    parent_id    uuid REFERENCES ProcedureList (procedure_id),
+    custom       boolean NOT NULL DEFAULT false
+);
+INSERT INTO ProcedureList (procedure_id, name, shortname) VALUES
+    ('00000001-0000-0000-0000-000000000000', 'Наблюдение', 'Н'),
+    ('00000002-0000-0000-0000-000000000000', 'Конкурсное производство', 'КП'),
+    ('00000003-0000-0000-0000-000000000000', 'Внешнее управление', 'ВУ'),
+    ('00000004-0000-0000-0000-000000000000', 'Отсутствующий должник', 'ОД'),
+    ('00000005-0000-0000-0000-000000000000', 'Наблюдение', 'Н'),
+    ('00000006-0000-0000-0000-000000000000', 'Конкурсное производство', 'КП'),
+    ('00000007-0000-0000-0000-000000000000', 'Внешнее управление', 'ВУ'),
+    ('00000008-0000-0000-0000-000000000000', 'Отсутствующий должник', 'ОД'),
+    ('00000009-0000-0000-0000-000000000000', 'Реструктуризация долгов', 'РД'),
+    ('0000000a-0000-0000-0000-000000000000', 'Реализация имущества', 'РИ'),
+    ('0000000b-0000-0000-0000-000000000000', 'Умерший должник', 'УД');
