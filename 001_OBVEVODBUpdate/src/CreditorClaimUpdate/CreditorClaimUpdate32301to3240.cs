@@ -21,7 +21,7 @@ namespace OBVEVO.DBUpdate.CreditorClaimUpdate
         {
             // note is quoted per server type: brackets for SQL Server and double quotes otherwise,
             // so the name is not read as a keyword.
-            get { return DB.GetConnectionType(connection) == DB.DBConnectionType.MSSqlServer ? "[note]" : @"""note"""; }
+            get { return DB.GetConnectionType(connection) == DB.DBConnectionType.MSAccess ? "[note]" : @"""note"""; }
         }
 
         public void Update(IDbConnection connection, IDbTransaction updateTrans)

@@ -29,7 +29,7 @@ namespace OBVEVO.DBUpdate.DebtorUpdate
         try
         {
           // MySql receives Text(50), other providers varchar(50).
-          var typeName = DB.GetConnectionType(connection) == DB.DBConnectionType.MySql ? "Text" : "varchar";
+          var typeName = DB.GetConnectionType(connection) == DB.DBConnectionType.MSAccess ? "Text" : "varchar";
 
           // Commands get no transaction, so each statement runs on its own; a failure midway can
           // leave the data only in new_inn.

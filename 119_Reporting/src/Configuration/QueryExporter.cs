@@ -18,8 +18,8 @@ namespace Configuration
         /// <param name="writer">The writer.</param>
         public static void ExportQuery(string query, StreamWriter writer)
         {
-            AmaDatabase.OpenDatabaseConnectionBySettingsConfig(false);
-            IDbCommand command = AmaDatabase.g_Connection.CreateCommand();
+            DB.OpenDatabaseConnectionBySettingsConfig(false);
+            IDbCommand command = DB.g_Connection.CreateCommand();
             command.CommandText = query;
             IDataReader reader = command.ExecuteReader();
             if (reader != null)

@@ -83,7 +83,7 @@ namespace Reporting
         /// </summary>
         public string QueryRowText(string query)
         {
-            IDbCommand command = AmaDatabase.g_Connection.CreateCommand();
+            IDbCommand command = DB.g_Connection.CreateCommand();
             command.CommandText = query;
             IDataReader reader = command.ExecuteReader();
             // A table with no rows still yields one row from Count(*), so an empty result means

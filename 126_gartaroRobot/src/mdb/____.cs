@@ -1180,7 +1180,7 @@ namespace GARTARO.Robot.mdb
                 // LIMIT. An empty Task table throws when the null scalar is unboxed to Guid.
                 string SQLServerDelete = "SELECT TOP 1 id_Task FROM Task";
                 string MySQLDelete = "SELECT id_Task FROM Task LIMIT 1";
-                if (DB.GetConnectionType(connection) == DB.DBConnectionType.MSSQL)
+                if (DB.GetConnectionType(connection) == DB.DBConnectionType.MSAccess)
                 {
                     cmd.CommandText = SQLServerDelete;
                 }
@@ -1504,7 +1504,7 @@ namespace GARTARO.Robot.mdb
             {
                 string SQLServerDelete = "SELECT TOP 1 contact_id FROM Contact";
                 string MySQLDelete = "SELECT contact_id FROM Contact LIMIT 1";
-                if (DB.GetConnectionType(connection) == DB.DBConnectionType.MSSQL)
+                if (DB.GetConnectionType(connection) == DB.DBConnectionType.MSAccess)
                 {
                     query.CommandText = SQLServerDelete;
                 }
@@ -1522,7 +1522,7 @@ namespace GARTARO.Robot.mdb
             {
                 string SQLServerDelete = "SELECT TOP 1 manager_id FROM Manager";
                 string MySQLDelete = "SELECT manager_id FROM Manager LIMIT 1";
-                if (DB.GetConnectionType(connection) == DB.DBConnectionType.MSSQL)
+                if (DB.GetConnectionType(connection) == DB.DBConnectionType.MSAccess)
                 {
                     query.CommandText = SQLServerDelete;
                 }

@@ -155,7 +155,7 @@ Public Class AdminForm
         ' licence dialog opens only for a prepared database when both return False. If managers
         ' still cannot be refreshed after the dialog, the form closes and the remaining checks are
         ' skipped.
-        If AmaState.GetStatusAma(True) = StatusDB.Prepared AndAlso (Not LicenseManager2.RefreshAllManagers() And Not LicenseManager2.IsLicenseValid()) Then
+        If AmaState.GetStatusAma(True) = StatusDB.Ok AndAlso (Not LicenseManager2.RefreshAllManagers() And Not LicenseManager2.IsLicenseValid()) Then
             Dim frm As New LicenceManagerForm
             frm.ShowDialog()
             If Not LicenseManager2.RefreshAllManagers() Then
@@ -178,7 +178,7 @@ Public Class AdminForm
 
         ' The maintenance-date check runs only for a prepared PocketAccess database with a full
         ' licence, not a replica base, and the check not disabled in settings.
-        If AmaState.GetStatusAma(True) = StatusDB.Prepared AndAlso GConnectionType = DBConnectionType.PocketAccess Then
+        If AmaState.GetStatusAma(True) = StatusDB.Ok AndAlso GConnectionType = DBConnectionType.MSAccess Then
             If validActual AndAlso Not isMaintDataSynchronized AndAlso Not Settings.Instance.IgnoreMaintenanceCheck Then
                 _controler.RecalculateMaintenanceDate()
                 _controler.ShowMaintenanceFormByMaintenanceDate()
@@ -220,7 +220,7 @@ Public Class AdminForm
 
     Private Sub RefreshDbView()
 
-        If DB.GConnectionType = OBVEVO.Data.DB.DBConnectionType.Postgres Then
+        If DB.GConnectionType = OBVEVO.Data.DB.DBConnectionType.PostgreSQL Then
             _adminViewModel.DbInfo.DbPath = String.Format("Postgres\{0}:{1}\{2}", Settings.Instance.PGDBServer, Settings.Instance.PGDBPort, Settings.Instance.PGDBName)
         Else
             _adminViewModel.DbInfo.DbPath = Settings.Instance.ADBPath
@@ -229,7 +229,7 @@ Public Class AdminForm
         ' Plain string comparison of full paths, made only for PocketAccess. ADBPath
         ' C:\Data\ama.mdb and AFMRoot C:\Data match; AFMRoot C:\Data\ does not, because
         ' GetDirectoryName drops the trailing separator.
-        If DB.GetConnectionType(DB.g_Connection) = DBConnectionType.PocketAccess AndAlso IO.Path.GetFullPath(Settings.Instance.AFMRoot) =
+        If DB.GetConnectionType(DB.g_Connection) = DBConnectionType.MSAccess AndAlso IO.Path.GetFullPath(Settings.Instance.AFMRoot) =
                                                IO.Path.GetDirectoryName(IO.Path.GetFullPath(Settings.Instance.ADBPath)) Then
             _adminViewModel.DbInfo.DbFilePath = "совпадает с путем до базы данных"
         Else
@@ -259,7 +259,7 @@ Public Class AdminForm
         ' The backup date is read only when the status is none of Empty, EmptyOldVersion,
         ' OpeningError or Locked, and it is parsed with ru-RU rules; otherwise the text set above
         ' stays.
-        If AmaState.GetStatusAma(True) <> StatusDB.Empty AndAlso AmaState.GetStatusAma(True) <> StatusDB.EmptyOldVersion AndAlso AmaState.GetStatusAma(True) <> StatusDB.OpeningError AndAlso AmaState.GetStatusAma(True) <> StatusDB.Locked AndAlso Date.TryParse(OBVEVO.Data.BO.SystemBO.GetSystemTableValue("DATEBACKUP", Nothing), Globalization.CultureInfo.CreateSpecificCulture("ru-RU"), Globalization.DateTimeStyles.None, Date_backup) Then
+        If AmaState.GetStatusAma(True) <> StatusDB.NotExist AndAlso AmaState.GetStatusAma(True) <> StatusDB.WrongCredentials AndAlso AmaState.GetStatusAma(True) <> StatusDB.ConnectionError AndAlso AmaState.GetStatusAma(True) <> StatusDB.NoAccess AndAlso Date.TryParse(OBVEVO.Data.BO.SystemBO.GetSystemTableValue("DATEBACKUP", Nothing), Globalization.CultureInfo.CreateSpecificCulture("ru-RU"), Globalization.DateTimeStyles.None, Date_backup) Then
             _adminViewModel.DbInfo.BackUpPath = Util.GetDateTime(Date_backup)
         End If
 

@@ -159,7 +159,7 @@ Namespace ManagerProcedureForms
 				If _cancelled Then Return
 
 				'Проверяем должно хватить места на дисках(база и метафайлы и дамп)
-				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbAccess Then
+				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
 					' On one drive, the database and the files must fit together. For example, 300
 					' MB of files plus a 200 MB database need 500 MB free.
 					If System.IO.Path.GetPathRoot(Settings.Instance.AConnectedFMRoot) = System.IO.Path.GetPathRoot(Settings.Instance.AConnectedDBPath) Then
@@ -188,7 +188,7 @@ Namespace ManagerProcedureForms
 							_cancelled = True : Return
 						End If
 					End If
-				Else 'DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbPostgres
+				Else 'DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.PostgreSQL
 					'Проверяем наличие на диске достаточного места для восстановления из резервной копии
 					If _filesSize > Util.GetFreeSpace(System.IO.Path.GetPathRoot(Settings.Instance.AConnectedFMRoot)) Then 'Если на диске Метафайлов мало места
 						_cancelled = True
@@ -198,7 +198,7 @@ Namespace ManagerProcedureForms
 					End If
 				End If
 
-				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbPostgres Then
+				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.PostgreSQL Then
 					Try
 						PgUtilsWorker.CheckPostgresServerAndUtilVersions(DB.g_Connection, Path.Combine(Settings.Instance.PgUtilsDir, "pg_restore.exe"))
 					Catch ex As FileNotFoundException
@@ -258,7 +258,7 @@ Namespace ManagerProcedureForms
 				End If
 				' Access has no dump step, so its remaining step numbers are one lower than for
 				' PostgreSQL.
-				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbAccess Then
+				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
 					_progress.ExitCode = 4
 				Else
 					_progress.ExitCode = 5
@@ -271,7 +271,7 @@ Namespace ManagerProcedureForms
 				DeleteFoldersTemp()
 				If _cancelled Then Return
 
-				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbAccess Then
+				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
 					_progress.ExitCode = 5
 				Else
 					_progress.ExitCode = 6
@@ -346,7 +346,7 @@ Namespace ManagerProcedureForms
 				_progress.ExitCode = 0
 				RaiseProgress()
 
-				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbPostgres Then
+				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.PostgreSQL Then
 					_progress.CommandLine = "Выгрузка дампа базы PostgreSQL"
 					RaiseProgress()
 					Try
@@ -375,7 +375,7 @@ Namespace ManagerProcedureForms
 				'Создаем список файлов базы данных
 				CreateCopyDatabase()
 
-				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbPostgres Then
+				If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.PostgreSQL Then
 					AddDumpToZip()
 				End If
 				If _cancelled Then Return
@@ -539,7 +539,7 @@ Namespace ManagerProcedureForms
 			_filesToArchive.Clear()
 
 			'Получаем файлы базы данных
-			If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbAccess Then
+			If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
 				'Получаем папку к базе данных
 				_baseFolder = Path.GetDirectoryName(Settings.Instance.AConnectedDBPath) + "\"
 				'Помещаем в коллекцию
@@ -1081,10 +1081,10 @@ Namespace ManagerProcedureForms
 					RaiseProgress()
 					'Подсчитываем размер базы данных (или дампа) и остальных файлов
 					Dim strFileName As String = System.IO.Path.GetFileName(entryName).ToLower
-					If strFileName = System.IO.Path.GetFileName(Settings.Instance.AConnectedDBPath) AndAlso DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbAccess Then
+					If strFileName = System.IO.Path.GetFileName(Settings.Instance.AConnectedDBPath) AndAlso DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
 						_databaseSize = _databaseSize + deflateEntry.Size
 					ElseIf strFileName = dumpBackupName OrElse strFileName = dumpBakName Then
-						If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbPostgres Then
+						If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.PostgreSQL Then
 							_databaseSize = _databaseSize + deflateEntry.Size
 						Else
 							_filesSize = _filesSize + deflateEntry.Size

@@ -86,7 +86,7 @@ Public Class DatabaseUpdateWorker
         Me.WorkerReportsProgress = True
         Me.WorkerSupportsCancellation = True
 
-        If GetConnectionType(g_Connection) = DBConnectionType.OleDb Then
+        If GetConnectionType(g_Connection) = DBConnectionType.MSAccess Then
             _dbFolder = Path.GetDirectoryName(Settings.Instance.AConnectedDBPath)
         Else
             _dbFolder = Settings.Instance.AConnectedFMRoot
@@ -96,7 +96,7 @@ Public Class DatabaseUpdateWorker
         _tempDbPath = Path.Combine(_dbFolder, "_tempDB")
         ' For PostgreSQL the temp file is a pg_dump archive named "_tempDB.backup". For Access it
         ' is a plain copy of the database file named "_tempDB".
-        If (GetConnectionType(g_Connection) = DBConnectionType.PostgreSql) Then
+        If (GetConnectionType(g_Connection) = DBConnectionType.PostgreSQL) Then
             _tempDbPath += ".backup"
         End If
         _versionReleases = New List(Of VersionRelease)
@@ -225,7 +225,7 @@ Public Class DatabaseUpdateWorker
     ''' the run as an error.
     ''' </summary>
     Private Function CheckPgUtils() As Boolean
-        If (GetConnectionType(g_Connection) = DBConnectionType.PostgreSql) Then
+        If (GetConnectionType(g_Connection) = DBConnectionType.PostgreSQL) Then
             Try
                 PgUtilsWorker.CheckPostgresServerAndUtilVersions(g_Connection, Path.Combine(Settings.Instance.PgUtilsDir, "pg_dump.exe"))
             Catch ex As IO.FileNotFoundException
@@ -287,7 +287,7 @@ Public Class DatabaseUpdateWorker
 
         connection = g_Connection
 
-        If GetConnectionType(connection) = DBConnectionType.PostgreSql Then
+        If GetConnectionType(connection) = DBConnectionType.PostgreSQL Then
             ' A PostgreSQL database below 3.120 is refused before any script runs. Access
             ' databases have no lower limit here.
             If Not Me.IsPgSupportedVersion(fromVersion.Version) Then
@@ -472,7 +472,7 @@ Public Class DatabaseUpdateWorker
         Dim transaction As IDbTransaction = Nothing
 
         ' Access gets no transaction, and every step below receives Nothing.
-        If (GetConnectionType(connection) = DBConnectionType.PostgreSql) Then
+        If (GetConnectionType(connection) = DBConnectionType.PostgreSQL) Then
             transaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
         End If
 
@@ -583,7 +583,7 @@ Public Class DatabaseUpdateWorker
             ' Runs inside the same transaction, before the commit. It runs only when the
             ' configured PostgreSQL user is a superuser; otherwise permissions are left as they
             ' are.
-            If GetConnectionType(connection) = DBConnectionType.PostgreSql Then
+            If GetConnectionType(connection) = DBConnectionType.PostgreSQL Then
                 Dim pgUser = Settings.Instance.PGDBUser
                 If BO.PGPermissionsBO.IsSuperuser(connection, pgUser, transaction) Then
                     ReportProgress(_progress, "Обновление прав на работу с объектами базы данных")
@@ -606,7 +606,7 @@ Public Class DatabaseUpdateWorker
     ''' open at the end of the file is run as a last statement.
     ''' </summary>
     Private Sub ExecuteScript(ByVal connection As IDbConnection, ByVal scriptName As String, Optional transaction As IDbTransaction = Nothing)
-        If (GConnectionType = DBConnectionType.PostgreSql) Then
+        If (GConnectionType = DBConnectionType.PostgreSQL) Then
             ' The "-pg" suffix goes in front of ".sql", so "update.sql" becomes "update-pg.sql".
             ' scriptName must contain ".sql"; otherwise IndexOf returns -1 and Insert throws.
             scriptName = scriptName.Insert(scriptName.IndexOf(".sql"), "-pg")
@@ -675,7 +675,7 @@ Public Class DatabaseUpdateWorker
     Private Sub UpdateActionDocuments(ByVal command As String, connection As IDbConnection, Optional transaction As IDbTransaction = Nothing)
         Try
             Dim guidPattern = String.Empty
-            If (GetConnectionType(connection) = DBConnectionType.PostgreSql) Then _
+            If (GetConnectionType(connection) = DBConnectionType.PostgreSQL) Then _
                 guidPattern = "\'[0-9a-fA-F]{8}-([0-9a-fA-F]{4}-){3}[0-9a-fA-F]{12}\'" Else _
                 guidPattern = "\{[0-9a-fA-F]{8}-([0-9a-fA-F]{4}-){3}[0-9a-fA-F]{12}\}"
 
@@ -733,7 +733,7 @@ Public Class DatabaseUpdateWorker
 
             Try
                 ' The column type is Text on Access and varchar on PostgreSQL, 255 long on both.
-                Dim text = CType(IIf(GConnectionType = DBConnectionType.OleDb, "Text", "varchar"), String)
+                Dim text = CType(IIf(GConnectionType = DBConnectionType.MSAccess, "Text", "varchar"), String)
                 Dim command = connection.CreateCommand()
                 command.CommandText = String.Format("ALTER TABLE Contact ADD COLUMN shortname {0}(255)", text)
                 command.ExecuteNonQuery()
@@ -766,7 +766,7 @@ Public Class DatabaseUpdateWorker
 
                 ' Amounts use Currency on Access and numeric(19,4) on PostgreSQL, that is 19
                 ' digits with 4 after the point.
-                If GConnectionType = DBConnectionType.OleDb Then
+                If GConnectionType = DBConnectionType.MSAccess Then
                     textTableType = "Text"
                     integerTableType = "Integer"
                     doubleTableType = "Currency"
@@ -819,7 +819,7 @@ Public Class DatabaseUpdateWorker
                 Dim textTableType As String = CType(String.Empty, String)
                 Dim doubleTableType As String = CType(String.Empty, String)
 
-                If GConnectionType = DBConnectionType.OleDb Then
+                If GConnectionType = DBConnectionType.MSAccess Then
                     textTableType = "Text"
                     doubleTableType = "Currency"
                 Else
@@ -1126,7 +1126,7 @@ Public Class DatabaseUpdateWorker
             ' Skipped when UpdateTo2731 already made the attempt earlier in this run.
             If (_addContactShortName) Then
                 Try
-                    Dim text As String = CType(IIf(GConnectionType = DBConnectionType.OleDb, "Text", "varchar"),
+                    Dim text As String = CType(IIf(GConnectionType = DBConnectionType.MSAccess, "Text", "varchar"),
                             String)
                     Dim command = connection.CreateCommand()
                     command.CommandText = String.Format("ALTER TABLE [Contact] ADD COLUMN shortname {0}(255)", text)

@@ -92,7 +92,7 @@ Public Class DbSettingsForm
             Dim isCorrectLicense As Boolean = True
             ' Only the two normal states get a license check. For the others isCorrectLicense
             ' stays True, so the status text is shown as is.
-            If status = DB.StatusDB.DBIsNormalAndUpdated OrElse status = DB.StatusDB.DBIsNormalUpdateable Then
+            If status = DB.StatusDB.Ok OrElse status = DB.StatusDB.UpdateNeeded Then
                 isCorrectLicense = IsValidLicense()
             End If
             ShowStatusDB(status, isCorrectLicense)
@@ -105,10 +105,10 @@ Public Class DbSettingsForm
 
     Private Sub ShowStatusDB(status As DB.StatusDB, isCorrectLicense As Boolean)
         Select Case status
-            Case DB.StatusDB.DBIsNoDB
+            Case DB.StatusDB.ConnectionError
                 lblDbStatusValue.Text = "Не удалось подключиться к базе данных"
                 lblDbStatusValue.ForeColor = Color.Red
-            Case DB.StatusDB.DBNotExist
+            Case DB.StatusDB.NotExist
                 If DB.GConnectionType = DB.DBConnectionType.MSAccess Then
                     lblDbStatusValue.Text = "Файл базы данных не найден"
                     lblDbStatusValue.ForeColor = Color.Red
@@ -116,20 +116,20 @@ Public Class DbSettingsForm
                     lblDbStatusValue.Text = "БД PostgreSQL не существует"
                     lblDbStatusValue.ForeColor = Color.Red
                 End If
-            Case DB.StatusDB.DBIsNew
+            Case DB.StatusDB.NewDatabase
                 lblDbStatusValue.Text = "Используется новая база данных"
                 lblDbStatusValue.ForeColor = Color.Red
 
-            Case DB.StatusDB.DBIsNormalAndUpdated
+            Case DB.StatusDB.Ok
                 lblDbStatusValue.Text = "Нормальное"
                 lblDbStatusValue.ForeColor = Color.Green
-            Case DB.StatusDB.DBIsNormalUpdateable
+            Case DB.StatusDB.UpdateNeeded
                 lblDbStatusValue.Text = "Нормальное, но потребуется обновление"
                 lblDbStatusValue.ForeColor = Color.Green
-            Case DB.StatusDB.wrongLoginOrPassword
+            Case DB.StatusDB.WrongCredentials
                 lblDbStatusValue.Text = "Введены неверный логин или пароль пользователя"
                 lblDbStatusValue.ForeColor = Color.Red
-            Case DB.StatusDB.NoAccessToDB
+            Case DB.StatusDB.NoAccess
                 lblDbStatusValue.Text = "Нет доступа к СУБД PostgreSQL"
                 lblDbStatusValue.ForeColor = Color.Red
 
@@ -145,7 +145,7 @@ Public Class DbSettingsForm
 
     Private Sub FillDBTypesList()
         DbTypeList.Items.Add(New DbTypeItem("MS Access", DB.DBConnectionType.MSAccess))
-        DbTypeList.Items.Add(New DbTypeItem("PostgreSQL", DB.DBConnectionType.PostgeSQL))
+        DbTypeList.Items.Add(New DbTypeItem("PostgreSQL", DB.DBConnectionType.PostgreSQL))
     End Sub
 
     Private Sub RestoreManagerSettings()
@@ -184,7 +184,7 @@ Public Class DbSettingsForm
         Select Case GetSelectedDBType()
             Case DB.DBConnectionType.MSAccess
                 result.ConnectionTypeCode = "MA"
-            Case DB.DBConnectionType.PostgeSQL
+            Case DB.DBConnectionType.PostgreSQL
                 result.ConnectionTypeCode = "PG"
         End Select
         Return result
@@ -216,7 +216,7 @@ Public Class DbSettingsForm
     End Sub
 
     Private Function AllValid() As Boolean
-        If GetSelectedDBType() = DB.DBConnectionType.PostgeSQL Then Return ValidatePostgreSQLConnectionData()
+        If GetSelectedDBType() = DB.DBConnectionType.PostgreSQL Then Return ValidatePostgreSQLConnectionData()
         Return True
     End Function
 
@@ -259,7 +259,7 @@ Public Class DbSettingsForm
             Case DB.DBConnectionType.MSAccess
                 Settings.Instance.SetDBPath(data.AccessDbPath)
                 Settings.Instance.SetLocalDBPath(data.LocalDbPath)
-            Case DB.DBConnectionType.PostgeSQL
+            Case DB.DBConnectionType.PostgreSQL
                 Settings.Instance.SetDBServer(data.Server)
                 Settings.Instance.SetDBName(data.DatabaseName)
                 Settings.Instance.SetDBPort(data.Port)
@@ -299,7 +299,7 @@ Public Class DbSettingsForm
             Case DB.DBConnectionType.MSAccess
                 tlpPGSettings.Visible = False
                 tlpMASettings.Visible = True
-            Case DB.DBConnectionType.PostgeSQL
+            Case DB.DBConnectionType.PostgreSQL
                 tlpMASettings.Visible = False
                 tlpPGSettings.Visible = True
             Case Else
@@ -311,7 +311,7 @@ Public Class DbSettingsForm
 
         ' Only while PostgreSQL is selected do its boxes raise Validating. With MS Access selected
         ' they are not coloured.
-        ControlConnectionChecks(type = DB.DBConnectionType.PostgeSQL)
+        ControlConnectionChecks(type = DB.DBConnectionType.PostgreSQL)
         'Проверяем состояние базы данных при текущих настройках
         If type <> DB.DBConnectionType.None Then CheckAndShowStatusDB()
     End Sub
@@ -352,7 +352,7 @@ Public Class DbSettingsForm
         isCorrectLicense = True
 
         'проверяем на соответствие текущей лицензии только когда загрузка была успешна
-        If status = DB.StatusDB.DBIsNormalAndUpdated OrElse status = DB.StatusDB.DBIsNormalUpdateable Then
+        If status = DB.StatusDB.Ok OrElse status = DB.StatusDB.UpdateNeeded Then
             'можно не проверять лицензию в случае если в базе нет никаких данных
             isCorrectLicense = IsValidLicense()
             ShowStatusDB(status, isCorrectLicense)

@@ -303,7 +303,7 @@ Namespace ManagerProcedureForms
                         M.ContractNumber = cm.ContractNumber
                         Result(i) = New LicenseInfo(M.LastName, M.MiddleName, M.FirstName, M.RegistrarName, M.KeyDate, True, cm.MaxDeptors, M.SupportKeyDate, M.TerminalCount, M.ElrolorNumber, M.ContractNumber)
                         With Result(i)
-                            If DB.GetStatusDB() = DB.StatusDB.onSql Then
+                            If DB.GetStatusDB() = DB.StatusDB.Ok Then
                                 Result(i).Login = ManagerBO.CreateManagerRecord(.FirstName, .MiddleName, .LastName, .ElrolorNumber, .MaxDeptors > 0).login
                             End If
                         End With

@@ -76,7 +76,7 @@ Public Class LicenceManagerForm
         Try
             ' The form closes unless the database check passes or the database status is UpdateDB
             ' or NewDB.
-            If Not DB.CheckDatabase AndAlso AppSession.GetStatusDB(True) <> DB.StatusDB.UpdateDB AndAlso AppSession.GetStatusDB(True) <> DB.StatusDB.NewDB Then
+            If Not DB.CheckDatabase AndAlso AppSession.GetStatusDB(True) <> DB.StatusDB.UpdateNeeded AndAlso AppSession.GetStatusDB(True) <> DB.StatusDB.NewDatabase Then
                 Close()
                 Exit Sub
             End If
@@ -102,12 +102,12 @@ Public Class LicenceManagerForm
     Private Sub SetButtonsEnabled()
         ' New is enabled only while the status is UpdateDB, and in support mode only while the
         ' list is empty.
-        If AppSession.GetStatusDB(True) <> DB.StatusDB.UpdateDB OrElse (IsSupport AndAlso lbLicence.Items.Count > 0) Then
+        If AppSession.GetStatusDB(True) <> DB.StatusDB.UpdateNeeded OrElse (IsSupport AndAlso lbLicence.Items.Count > 0) Then
             btnNew.Enabled = False
         Else
             btnNew.Enabled = True
         End If
-        btnDelete.Enabled = AppSession.GetStatusDB(True) = DB.StatusDB.UpdateDB
+        btnDelete.Enabled = AppSession.GetStatusDB(True) = DB.StatusDB.UpdateNeeded
         bttnApplySupportKey.Enabled = lbLicence.Items.Count > 0
     End Sub
 

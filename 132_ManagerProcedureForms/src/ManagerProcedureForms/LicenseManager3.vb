@@ -212,7 +212,7 @@ Partial Public Class LicenseManager3
                 EnsureDatabaseId()
             End If
             RaiseEvent FinishedReceivingLicense()
-            If AppSession.GetDatabaseStatus(True) = DB.StatusDB.РазрешенаРаботаСДипломомПервогоВуза OrElse AppSession.GetDatabaseStatus(True) = DB.StatusDB.РазрешенаРаботаСДокументомПодтверждающимПолучениеПравНаРаботуСПерсональнымиДанными Then
+            If AppSession.GetDatabaseStatus(True) = DB.StatusDB.UpdateNeeded OrElse AppSession.GetDatabaseStatus(True) = DB.StatusDB.Ok Then
                 OBVEVO.Analytics.GoogleAnalytics.Instance().SetAttributes(AppSession.APPVersion.Version.ToString, response.contract_number, SystemBO.GetSystemTableValue("IDDATABASE", Nothing))
             End If
         Catch ex As Exception

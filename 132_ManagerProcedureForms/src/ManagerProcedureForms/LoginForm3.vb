@@ -126,7 +126,7 @@ Namespace ManagerProcedureForms
 				Call OBVEVO.Data.DB.GetStatusDB()
 				' Goes to the admin form only when the database check fails and the state is not
 				' TunedDB.
-				If Not OBVEVO.Data.DB.CheckDatabase() AndAlso AmaState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.TunedDB Then
+				If Not OBVEVO.Data.DB.CheckDatabase() AndAlso AmaState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.UpdateNeeded Then
 					Return StartupAction.RunFormAdmin
 				End If
 
@@ -141,24 +141,24 @@ Namespace ManagerProcedureForms
 
 				Select Case AmaState.GetStatusRegistred
 					Case OBVEVO.WorkContext.StatusRegistred.IsSupported
-						If AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.TunedDB AndAlso Not ShowRegistrationDialog() Then
+						If AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
 							Return StartupAction.Close
 						End If
 					Case OBVEVO.WorkContext.StatusRegistred.PureTrial, OBVEVO.WorkContext.StatusRegistred.PureTrialExpired
 						' For trial states, the registration dialog is offered only while the
 						' trial end date has not passed.
-						If AmaState.MaxTrialDate >= DateTime.Now AndAlso AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.TunedDB AndAlso Not ShowRegistrationDialog() Then
+						If AmaState.MaxTrialDate >= DateTime.Now AndAlso AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
 							Return StartupAction.Close
 						End If
 					Case OBVEVO.WorkContext.StatusRegistred.IsSupportedExpired, OBVEVO.WorkContext.StatusRegistred.NotSupported
-						If AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.TunedDB AndAlso Not ShowRegistrationDialog() Then
+						If AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
 							Return StartupAction.Close
 						End If
 				End Select
 
 				' Any state other than OpenDB, including TunedDB after registration, sends the
 				' user to the admin form.
-				If AmaState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.OpenDB Then
+				If AmaState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.Ok Then
 					Return StartupAction.RunFormAdmin
 				End If
 
@@ -515,8 +515,8 @@ Namespace ManagerProcedureForms
 			' The mere presence of the setting disables maintenance, whatever its value.
 			' Maintenance runs only on an open Access database with a current, non-trial licence.
 			If Configuration.ConfigurationManager.AppSettings("do-not-optimize-db-on-start") Is Nothing AndAlso
-				AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.OpenDB AndAlso
-				OBVEVO.Data.DB.GConnectionType = OBVEVO.Data.DB.DBConnectionType.Acess AndAlso
+				AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.Ok AndAlso
+				OBVEVO.Data.DB.GConnectionType = OBVEVO.Data.DB.DBConnectionType.MSAccess AndAlso
 				Not Settings.Instance.IgnoreMaintenanceCheck AndAlso
 				CanRunMaintenance() Then
 
@@ -551,9 +551,9 @@ Namespace ManagerProcedureForms
 		Private Function IsDatabaseConnected() As Boolean
 			Dim paradoxDBState As OBVEVO.Data.DB.StatusDB = AmaState.GetStatusDB(True)
 
-			Return (paradoxDBState = OBVEVO.Data.DB.StatusDB.OpenDB) OrElse
-				 (paradoxDBState = OBVEVO.Data.DB.StatusDB.PartiallyOpenDB) OrElse
-				 (paradoxDBState = OBVEVO.Data.DB.StatusDB.TunedDB)
+			Return (paradoxDBState = OBVEVO.Data.DB.StatusDB.Ok) OrElse
+				 (paradoxDBState = OBVEVO.Data.DB.StatusDB.NewDatabase) OrElse
+				 (paradoxDBState = OBVEVO.Data.DB.StatusDB.UpdateNeeded)
 		End Function
 
 		Private Sub OpenMainForm()
@@ -613,7 +613,7 @@ Namespace ManagerProcedureForms
 
 			FLog.InfoFormat("DBType: {0}", dbstr)
 
-			If OBVEVO.Data.DB.GetConnectionType(OBVEVO.Data.DB.g_Connection) = OBVEVO.Data.DB.DBConnectionType.Acess Then
+			If OBVEVO.Data.DB.GetConnectionType(OBVEVO.Data.DB.g_Connection) = OBVEVO.Data.DB.DBConnectionType.MSAccess Then
 				FLog.InfoFormat("DB: {0}", Settings.Instance.AConnectedDBPath)
 				FLog.InfoFormat("ReplicaDB: {0}", Settings.Instance.AReplicaDBPath)
 			Else

@@ -298,7 +298,7 @@ Partial Public Class MainController
         Dim syncrStart As New ReplicaSyncForm
         If syncrStart.ShowDialog(AMAState.MainForm) = DialogResult.OK Then
             ' Сбрасывам путь к локальной базе
-            DB.ResetLocalDBPath()
+            Settings.Instance.ResetLocalDBPath()
             ' Обновляем состояние на таскбаре
             RestoreMainDatabaseState()
             'Функция измененения числа автономных баз
@@ -363,7 +363,7 @@ Partial Public Class MainController
                 ' The versions are compared while the offline database is still the connected one.
                 ' The result is kept and acted on only after the local path has been reset.
                 Dim falg As Boolean = CompareDbVersions()
-                DB.ResetLocalDBPath()
+                Settings.Instance.ResetLocalDBPath()
                 DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.DMS_LocalDB_End_Synchronization)
                 ' On a version mismatch the local path is already reset, but the replica counter
                 ' is not lowered. All windows are closed and the main window is reopened instead

@@ -49,7 +49,7 @@ Public Class RestoreDataWizard
             TextBoxPathZip.Text = Environment.GetFolderPath(Environment.SpecialFolder.Desktop) & "\"
 		End If
 
-		If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.File Then
+		If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
 			' For file connections the PostgreSQL row is hidden and the cleanup row moves up into
 			' its slot at the same Top.
 			Me.PictureBox4.Top = 132
@@ -293,7 +293,7 @@ Public Class RestoreDataWizard
                 Dim Picture As PictureBox = Nothing
                 ' For file connections the PostgreSQL row is hidden, so stage 3 marks the row that
                 ' was moved into its place.
-                If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.File Then
+                If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
                     Label = Me.LabelStep4
                     Picture = Me.PictureBox4
                 Else

@@ -107,7 +107,7 @@ Public Class AdminForm
         Timer1.Enabled = False
         ' And does not short-circuit, so both licence checks always run. The dialog is offered
         ' only for a normal database with no activated manager and no valid licence.
-        If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.NormalDB AndAlso (Not LicenseManager2.ActivateAnyManager() And Not LicenseManager2.HasValidLicense()) Then
+        If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.Ok AndAlso (Not LicenseManager2.ActivateAnyManager() And Not LicenseManager2.HasValidLicense()) Then
             Dim t As LicenceManagerForm = New LicenceManagerForm
             t.ShowDialog()
             ' If the dialog still leaves no manager activated, the window closes without
@@ -129,8 +129,8 @@ Public Class AdminForm
 
         ' The date check runs only for a normal ADB database that has a registered licence, is not
         ' a replica and is not excluded by settings.
-        If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.NormalDB Then
-            If OBVEVO.Data.DB.GConnectionType = OBVEVO.Data.DB.DBConnectionType.ADB Then
+        If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.Ok Then
+            If OBVEVO.Data.DB.GConnectionType = OBVEVO.Data.DB.DBConnectionType.MSAccess Then
                 If registredLicense AndAlso Not isReplicaDb AndAlso Not OBVEVO.Common.Settings.Instance.IgnoreMaintenanceCheck Then
                     Controller_.RecalculateMaintenanceDate()
                     Controller_.ShowMaintenanceFormByMaintenanceDate()
@@ -168,7 +168,7 @@ Public Class AdminForm
     End Sub
 
     Private Sub RefreshDbInfo()
-        If OBVEVO.Data.DB.GConnectionType = OBVEVO.Data.DB.DBConnectionType.PostgresDB Then
+        If OBVEVO.Data.DB.GConnectionType = OBVEVO.Data.DB.DBConnectionType.PostgreSQL Then
             ' For example, server srv, port 5432 and database ama give Postgres\srv:5432\ama.
             AdminPanelViewModel.DbInfo.DbPath = String.Format("Postgres\{0}:{1}\{2}", OBVEVO.Common.Settings.Instance.PGDBServer, OBVEVO.Common.Settings.Instance.PGDBPort, OBVEVO.Common.Settings.Instance.PGDBName)
         Else
@@ -177,7 +177,7 @@ Public Class AdminForm
 
         ' This checks the live connection's type, while the path above follows the configured
         ' type, so the two can differ.
-        If OBVEVO.Data.DB.GetConnectionType(OBVEVO.Data.DB.g_Connection) = OBVEVO.Data.DB.DBConnectionType.ADB Then
+        If OBVEVO.Data.DB.GetConnectionType(OBVEVO.Data.DB.g_Connection) = OBVEVO.Data.DB.DBConnectionType.MSAccess Then
             ' Both sides are full paths compared as plain strings. A files folder equal to the
             ' database's own folder is shown as text instead.
             If IO.Path.GetFullPath(OBVEVO.Common.Settings.Instance.AFMRoot) = IO.Path.GetDirectoryName(IO.Path.GetFullPath(OBVEVO.Common.Settings.Instance.ADBPath)) Then
@@ -206,7 +206,7 @@ Public Class AdminForm
         AdminPanelViewModel.DbInfo.BackUpPath = "Не производилось"
         ' The backup date is read only for statuses other than these four. Otherwise, or when
         ' parsing fails, the text set above stays.
-        If WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.NotDB AndAlso WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.NeedUpdate AndAlso WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.EmptyDb AndAlso WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.AdminDB Then
+        If WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.NotExist AndAlso WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.ConnectionError AndAlso WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.WrongCredentials AndAlso WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.NoAccess Then
             Dim DdDateBackupStr As String = OBVEVO.Data.BO.SystemBO.GetSystemTableValue("DATEBACKUP")
             Dim DdDateBackup As DateTime
             ' Parsing uses ru-RU, so the day comes before the month.

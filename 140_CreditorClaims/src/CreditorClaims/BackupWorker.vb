@@ -143,7 +143,7 @@ Public Class BackupWorker
             ' For Access on a single drive, the database and the file storage must fit together.
             ' On separate drives each is checked against its own drive. For PostgreSQL only the
             ' file storage is checked. 5 242 880 bytes is shown as "5.00" MB.
-            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.Access Then
+            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
                 If Path.GetPathRoot(Settings.Instance.AConnectedFMRoot) = Path.GetPathRoot(Settings.Instance.AConnectedDBPath) Then
 
                     Dim backupSize As Long = Me.fileStorageSizeToRestore + Me.baseSizeToRestore
@@ -188,7 +188,7 @@ Public Class BackupWorker
                 isCancelProcess = True
                 Exit Sub
             End If
-            If OBVEVO.Data.DB.GetConnectionType(OBVEVO.Data.DB.g_Connection) = OBVEVO.Data.DB.DBConnectionType.Postgres Then
+            If OBVEVO.Data.DB.GetConnectionType(OBVEVO.Data.DB.g_Connection) = OBVEVO.Data.DB.DBConnectionType.PostgreSQL Then
                 Try
                     PgUtilsWorker.CheckPostgresServerAndUtilVersions(OBVEVO.Data.DB.g_Connection, Path.Combine(OBVEVO.Common.Settings.Instance.PgUtilsDir, "pg_restore.exe"))
                 Catch fnfex As FileNotFoundException
@@ -242,7 +242,7 @@ Public Class BackupWorker
 
             ' The PostgreSQL restore has an extra dump step, so its later step indexes are one
             ' higher.
-            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.Access Then
+            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
                 progressArgs.SelectedIndex = 3
             Else
                 progressArgs.SelectedIndex = 4
@@ -253,7 +253,7 @@ Public Class BackupWorker
             DeleteOldCopies()
             If isCancelProcess Then Exit Sub
 
-            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.Access Then
+            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
                 progressArgs.SelectedIndex = 4
             Else
                 progressArgs.SelectedIndex = 5
@@ -327,7 +327,7 @@ Public Class BackupWorker
 
             ReportProgress()
 
-            If OBVEVO.Data.DB.GetConnectionType(OBVEVO.Data.DB.g_Connection) = OBVEVO.Data.DB.DBConnectionType.Postgres Then
+            If OBVEVO.Data.DB.GetConnectionType(OBVEVO.Data.DB.g_Connection) = OBVEVO.Data.DB.DBConnectionType.PostgreSQL Then
                 progressArgs.Message = "Выгрузка дампа базы PostgreSQL"
                 ReportProgress()
 
@@ -362,7 +362,7 @@ Public Class BackupWorker
 
             CalculateBackupFiles()
 
-            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.Postgres Then
+            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.PostgreSQL Then
                 CalculateForPostgresDumpFile()
             End If
 
@@ -480,7 +480,7 @@ Public Class BackupWorker
     ''' </summary>
     Private Sub CalculateBackupFiles()
         backupFiles.Clear()
-        If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.Access Then
+        If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
             RootPath = Path.GetDirectoryName(Settings.Instance.AConnectedDBPath) + "\"
             backupFiles.Add(New FileEntry(RootPath, Settings.Instance.AConnectedDBPath.Replace(RootPath, "")))
             totalSizeToSave += New FileInfo(Settings.Instance.AConnectedDBPath).Length
@@ -588,7 +588,7 @@ Public Class BackupWorker
                 Next
             End If
             arrayFolder.Add(Settings.Instance.UserTemplateFolder(True))
-            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.Access Then
+            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
                 arrayFolder.Add(OBVEVO.Common.Settings.Instance.AConnectedDBPath)
             End If
             ' The suffix is computed before anything is renamed, because the renames themselves
@@ -936,9 +936,9 @@ Public Class BackupWorker
                 progressArgs.Progress += 1
                 ReportProgress()
                 Dim fileName As String = Path.GetFileName(entryName).ToLower()
-                If fileName = Path.GetFileName(Settings.Instance.AConnectedDBPath) AndAlso DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.Access Then
+                If fileName = Path.GetFileName(Settings.Instance.AConnectedDBPath) AndAlso DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
                     baseSizeToRestore += entry.Size
-                ElseIf (fileName = backupName OrElse fileName = bakName) AndAlso DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.Postgres Then
+                ElseIf (fileName = backupName OrElse fileName = bakName) AndAlso DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.PostgreSQL Then
                     baseSizeToRestore += entry.Size
                 Else
                     fileStorageSizeToRestore += entry.Size

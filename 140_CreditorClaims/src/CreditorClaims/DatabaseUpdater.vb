@@ -82,7 +82,7 @@ Public Class DatabaseUpdater
 
         ' For Access, the working folder is the one holding the database file. For PostgreSQL, it
         ' is the configured root folder.
-        If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.DBConnectionTypeMSAccess Then
+        If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
             _rootFolder = IO.Path.GetDirectoryName(Common.Settings.Instance.AConnectedDBPath)
         Else
             _rootFolder = Common.Settings.Instance.AConnectedFMRoot
@@ -91,7 +91,7 @@ Public Class DatabaseUpdater
         _tempDbPath = IO.Path.Combine(_rootFolder, "_tempDB")
         ' For PostgreSQL, the temporary file is a pg_dump backup, hence the ".backup" extension.
         ' For Access, it is a plain file copy named "_tempDB".
-        If (DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.DBConnectionTypePG) Then
+        If (DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.PostgreSQL) Then
             _tempDbPath += ".backup"
         End If
 
@@ -202,7 +202,7 @@ Public Class DatabaseUpdater
     End Sub
 
     Private Function CheckPgUtils() As Boolean
-        If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.DBConnectionTypePG Then
+        If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.PostgreSQL Then
             Try
                 PgUtilsWorker.CheckPostgresServerAndUtilVersions(DB.g_Connection, IO.Path.Combine(Common.Settings.Instance.PgUtilsDir, "pg_dump.exe"))
             Catch exFileNotFound As IO.FileNotFoundException
@@ -258,7 +258,7 @@ Public Class DatabaseUpdater
         ' PostgreSQL databases must already be at 3.120 or later. Every release after them then
         ' passes _IsPostgresVersionOk, so the list for the non-transactional loop is only ever
         ' filled for Access.
-        If (DB.GetConnectionType(updateDb) = DB.DBConnectionType.DBConnectionTypePG) AndAlso (Not _IsPostgresVersionOk(fromVersion.Version)) Then
+        If (DB.GetConnectionType(updateDb) = DB.DBConnectionType.PostgreSQL) AndAlso (Not _IsPostgresVersionOk(fromVersion.Version)) Then
             Throw New Exception("Обновление базы данных PostgreSQL доступно c версии 3.12.0.0")
         End If
         ReportProgress(_progress, "Запуск обновления")
@@ -389,7 +389,7 @@ Public Class DatabaseUpdater
 
     Private Sub UpdateReleasesAfterCounterReset(ByRef numSteps As Integer, ByVal releasesForUpdate As List(Of Common.VersionRelease), ByVal connection As IDbConnection)
         Dim transaction As IDbTransaction = Nothing
-        If (DB.GetConnectionType(connection) = DB.DBConnectionType.DBConnectionTypePG) Then
+        If (DB.GetConnectionType(connection) = DB.DBConnectionType.PostgreSQL) Then
             ' Only PostgreSQL gets a transaction. Access releases from 3.120 onward run their
             ' statements without one.
             transaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
@@ -482,7 +482,7 @@ Public Class DatabaseUpdater
                 _progress += numSteps
                 numSteps += 1
             Next
-            If (DB.GetConnectionType(connection) = DB.DBConnectionType.DBConnectionTypePG) Then
+            If (DB.GetConnectionType(connection) = DB.DBConnectionType.PostgreSQL) Then
                 Dim dbUserName = Common.Settings.Instance.PGDBUser
                 ' Permissions are updated only when the configured user is a superuser, and they
                 ' are committed in the same transaction as the releases.
@@ -513,7 +513,7 @@ Public Class DatabaseUpdater
         ' regional settings are.
         Dim mainVersion = Double.Parse(updateFileName.Substring(0, 4), CultureInfo.InvariantCulture)
 
-        If (DB.GConnectionType = DB.DBConnectionType.DBConnectionTypePG) Then
+        If (DB.GConnectionType = DB.DBConnectionType.PostgreSQL) Then
             ' The name must contain ".sql". "x.sql" becomes "x-pg.sql". With no ".sql", IndexOf
             ' returns -1 and Insert throws.
             updateFileName = updateFileName.Insert(updateFileName.IndexOf(".sql"), "-pg")
@@ -596,7 +596,7 @@ Public Class DatabaseUpdater
     Private Sub UpdateActionDocument(ByVal sql As String, ByVal connection As IDbConnection, Optional ByVal transaction As IDbTransaction = Nothing)
         Try
             Dim pattern As String = String.Empty
-            If (DB.GetConnectionType(connection) = DB.DBConnectionType.DBConnectionTypePG) Then
+            If (DB.GetConnectionType(connection) = DB.DBConnectionType.PostgreSQL) Then
                 ' PostgreSQL scripts write GUIDs as quoted literals, while Access scripts write
                 ' them in braces. \s matches exactly one whitespace character, so a statement
                 ' matches only with single spaces in those positions.
@@ -648,7 +648,7 @@ Public Class DatabaseUpdater
     Private Sub AddContactShortnameTo2731(ByVal dbVersion As Version, idbo As IDbConnection)
         If (dbVersion.Major = 2 AndAlso dbVersion.Minor = 73 AndAlso dbVersion.Build = 1) Then
             Try
-                Dim s As String = CStr(IIf(DB.GConnectionType = DB.DBConnectionType.DBConnectionTypeMSAccess, "Text", "varchar"))
+                Dim s As String = CStr(IIf(DB.GConnectionType = DB.DBConnectionType.MSAccess, "Text", "varchar"))
 
                 Dim command As IDbCommand = idbo.CreateCommand()
                 ' Runs outside any transaction. A failure is only logged, and the JSON update
@@ -672,7 +672,7 @@ Public Class DatabaseUpdater
                 Dim textType = String.Empty
                 Dim intType = String.Empty
                 Dim currencyType = String.Empty
-                If DB.GConnectionType = DB.DBConnectionType.DBConnectionTypeMSAccess Then
+                If DB.GConnectionType = DB.DBConnectionType.MSAccess Then
                     textType = "Text"
                     intType = "Integer"
                     currencyType = "Currency"
@@ -711,7 +711,7 @@ Public Class DatabaseUpdater
             Try
                 Dim textType = String.Empty
                 Dim currencyType = String.Empty
-                If DB.GConnectionType = DB.DBConnectionType.DBConnectionTypeMSAccess Then
+                If DB.GConnectionType = DB.DBConnectionType.MSAccess Then
                     textType = "Text"
                     currencyType = "Currency"
                 Else
@@ -924,7 +924,7 @@ Public Class DatabaseUpdater
             ' handling is the same as there.
             If _needAddShortname Then
                 Try
-                    Dim s As String = CStr(IIf(DB.GConnectionType = DB.DBConnectionType.DBConnectionTypeMSAccess, "Text", "varchar"))
+                    Dim s As String = CStr(IIf(DB.GConnectionType = DB.DBConnectionType.MSAccess, "Text", "varchar"))
 
                     Dim command As IDbCommand = idbo.CreateCommand()
                     command.CommandText = $"ALTER TABLE [Contact] ADD COLUMN shortname {s}(255)"

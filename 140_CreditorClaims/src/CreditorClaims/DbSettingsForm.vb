@@ -160,9 +160,9 @@ Public Class DbSettingsForm
         ' For any other type, ConnectionCode stays Nothing, so the collected settings never equal
         ' the loaded ones.
         Select Case _GetCurrentDBType()
-            Case DB.DBConnectionType.AccessDB
+            Case DB.DBConnectionType.MSAccess
                 settings.ConnectionCode = "MA"
-            Case DB.DBConnectionType.PostgresDB
+            Case DB.DBConnectionType.PostgreSQL
                 settings.ConnectionCode = "PG"
         End Select
 
@@ -243,7 +243,7 @@ Public Class DbSettingsForm
         fullLicence = True
         ' Only DataExists and UpdateNeeded allow saving. Every other status is shown, and the
         ' original settings are restored.
-        If dbStatus = DB.StatusDB.DataExists OrElse dbStatus = DB.StatusDB.UpdateNeeded Then
+        If dbStatus = DB.StatusDB.Ok OrElse dbStatus = DB.StatusDB.UpdateNeeded Then
             fullLicence = _CanJoinNonFullLicence()
 
             ShowDbStatus(dbStatus, fullLicence)
@@ -286,7 +286,7 @@ Public Class DbSettingsForm
                 lblDbStatusValue.Text = "Не удалось подключиться к базе данных"
                 lblDbStatusValue.ForeColor = Color.Red
             Case DB.StatusDB.NotExist
-                If DB.GConnectionType = DB.DBConnectionType.AccessDB Then
+                If DB.GConnectionType = DB.DBConnectionType.MSAccess Then
                     lblDbStatusValue.Text = "Файл базы данных не найден"
                     lblDbStatusValue.ForeColor = Color.Red
                 Else
@@ -296,7 +296,7 @@ Public Class DbSettingsForm
             Case DB.StatusDB.NewDatabase
                 lblDbStatusValue.Text = "Используется новая база данных"
                 lblDbStatusValue.ForeColor = Color.Red
-            Case DB.StatusDB.DataExists
+            Case DB.StatusDB.Ok
                 lblDbStatusValue.Text = "Нормальное"
                 lblDbStatusValue.ForeColor = Color.Green
             Case DB.StatusDB.UpdateNeeded
@@ -440,7 +440,7 @@ Public Class DbSettingsForm
         Dim result As Boolean
 
         ' Only the PostgreSQL fields are checked, and any other type passes without checks.
-        If _GetCurrentDBType() = DB.DBConnectionType.PostgresDB Then
+        If _GetCurrentDBType() = DB.DBConnectionType.PostgreSQL Then
             result = _IsPgFieldsValid()
         Else
             result = True
@@ -489,8 +489,8 @@ Public Class DbSettingsForm
     ''' Добавляет типы баз данных в соответствующий Combobox.
     ''' </summary>
     Private Sub _FillDBType()
-        DbTypeList.Items.Add(New DbTypeItem("MS Access", DB.DBConnectionType.AccessDB))
-        DbTypeList.Items.Add(New DbTypeItem("PostgreSQL", DB.DBConnectionType.PostgresDB))
+        DbTypeList.Items.Add(New DbTypeItem("MS Access", DB.DBConnectionType.MSAccess))
+        DbTypeList.Items.Add(New DbTypeItem("PostgreSQL", DB.DBConnectionType.PostgreSQL))
     End Sub
 
     ''' <summary>
@@ -521,7 +521,7 @@ Public Class DbSettingsForm
         If DbTypeList.SelectedIndex = -1 Then
             ' SelectedIndex is -1 before the list is filled or when no type matched the stored
             ' setting.
-            Return DB.DBConnectionType.NotSetDb
+            Return DB.DBConnectionType.None
         Else
             Return CType(DbTypeList.Items(DbTypeList.SelectedIndex), DbTypeItem).ConnectionType
         End If
@@ -565,11 +565,11 @@ Public Class DbSettingsForm
         Dim dbtype As DB.DBConnectionType = _GetCurrentDBType()
 
         Select Case dbtype
-            Case DB.DBConnectionType.AccessDB
+            Case DB.DBConnectionType.MSAccess
 
                 tlpPGSettings.Visible = False
                 tlpMASettings.Visible = True
-            Case DB.DBConnectionType.PostgresDB
+            Case DB.DBConnectionType.PostgreSQL
 
                 tlpMASettings.Visible = False
                 tlpPGSettings.Visible = True
@@ -585,10 +585,10 @@ Public Class DbSettingsForm
 
         ' CausesValidation is on only for PostgreSQL, so in Access mode the hidden server fields
         ' raise no Validating events.
-        _EnableFieldsValidation(dbtype = DB.DBConnectionType.PostgresDB)
+        _EnableFieldsValidation(dbtype = DB.DBConnectionType.PostgreSQL)
 
         ' Проверяем подключение, если тип базы данных выбран.
-        If dbtype <> DB.DBConnectionType.NotSetDb Then
+        If dbtype <> DB.DBConnectionType.None Then
             ' Choosing a type applies the form's values for the duration of the check only.
             ' _CheckDbSettings then restores the original connection.
             _CheckDbSettings()
@@ -630,7 +630,7 @@ Public Class DbSettingsForm
 
             dbStatus = DB.GetStatusDB()
 
-            If dbStatus = DB.StatusDB.DataExists OrElse dbStatus = DB.StatusDB.UpdateNeeded Then
+            If dbStatus = DB.StatusDB.Ok OrElse dbStatus = DB.StatusDB.UpdateNeeded Then
                 fullLicence = _CanJoinNonFullLicence()
             End If
 
@@ -666,10 +666,10 @@ Public Class DbSettingsForm
         ' cust.ConnectionCode. Only that type's group of fields is written, and the other group's
         ' stored values stay as they were.
         Select Case _GetCurrentDBType()
-            Case DB.DBConnectionType.AccessDB
+            Case DB.DBConnectionType.MSAccess
                 Settings.Instance.SetDBPath(cust.DbPath)
                 Settings.Instance.SetLocalDBPath(cust.LocalDbPath)
-            Case DB.DBConnectionType.PostgresDB
+            Case DB.DBConnectionType.PostgreSQL
                 Settings.Instance.SetDBServer(cust.Server)
                 Settings.Instance.SetDBName(cust.Database)
                 Settings.Instance.SetDBPort(cust.Port)

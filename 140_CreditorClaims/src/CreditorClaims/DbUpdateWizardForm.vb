@@ -92,7 +92,7 @@ Public Class DbUpdateWizardForm
                 Select Case _currentStep
                     Case 0
                         'Проверка пространства 
-                        If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.Local Then
+                        If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
                             If Not File.Exists(Settings.Instance.AConnectedDBPath) Then
                                 Alert.Warning(Me, "База данных не найдена")
                                 Exit Sub

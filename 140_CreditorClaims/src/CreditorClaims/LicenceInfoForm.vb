@@ -35,7 +35,7 @@ Public Class LicenceInfoForm
     ''' </summary>
     Private Function GetManagerLogin(ByVal managerName As String) As String
         Try
-            If DB.GetStatusDB() = DB.StatusDB.Connected Then
+            If DB.GetStatusDB() = DB.StatusDB.Ok Then
                 Dim managers As ManagerDS = ManagerBO.GetAll(Nothing)
                 For Each managerRow As ManagerDS.ManagerRow In managers.Manager
                     Dim name As String = ManagerBO.GetManagerName(managerRow, False)

@@ -77,7 +77,7 @@ Public Class LicenceManagerForm
             ' FullAccessCheckKeyFail. The Finally still restores the cursor after the early
             ' Return.
             If Not DB.CheckDatabase Then
-                If Not WorkspaceState.GetStatusDB(True) = DB.StatusDB.FullAccessCheckKeyFail AndAlso Not WorkspaceState.GetStatusDB(True) = DB.StatusDB.Full Then
+                If Not WorkspaceState.GetStatusDB(True) = DB.StatusDB.NewDatabase AndAlso Not WorkspaceState.GetStatusDB(True) = DB.StatusDB.UpdateNeeded Then
                     Me.Close()
                     Return
                 End If
@@ -106,13 +106,13 @@ Public Class LicenceManagerForm
         'управляем состоянием кнопок
 
         'если ключ существует и доступ к базе "в один клик"
-        If ((WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.Full) And (oneClickAccess)) AndAlso Me.lbLicence.Items.Count > 0 Then
+        If ((WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded) And (oneClickAccess)) AndAlso Me.lbLicence.Items.Count > 0 Then
             Me.btnNew.Enabled = False
         Else
             Me.btnNew.Enabled = True
         End If
 
-        Me.btnDelete.Enabled = WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.Full
+        Me.btnDelete.Enabled = WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded
         Me.bttnApplySupportKey.Enabled = Me.lbLicence.Items.Count > 0
 	End Sub
 

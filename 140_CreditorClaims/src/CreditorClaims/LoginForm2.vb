@@ -120,7 +120,7 @@ Namespace CreditorClaims
                 OBVEVO.Data.DB.GetStatusDB()
                 If OBVEVO.Data.DB.CheckDatabase() = False Then
                     ' 21.07.11 - Если обновление базы не закончилось удачей, показываем результат обновления базы
-                    If WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.NotUpdated Then
+                    If WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.UpdateNeeded Then
                         Return LoginResult.RunFormAdmin
                     End If
                 End If
@@ -140,7 +140,7 @@ Namespace CreditorClaims
                 Select Case WorkspaceState.GetStatusRegistred
                     Case OBVEVO.WorkContext.StatusRegistred.IsSupported
                         'если регистрация поддерживается
-                        If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.NotUpdated Then
+                        If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded Then
                             If Not DoUpdateDB() Then
                                 Return LoginResult.Close
                             End If
@@ -149,7 +149,7 @@ Namespace CreditorClaims
                     OBVEVO.WorkContext.StatusRegistred.PureTrialExpired
                         'если регистрация ознакомительная и дата тоже ознакомительная
                         If DateTime.Compare(WorkspaceState.MaxTrialDate, Date.Now) >= 0 Then
-                            If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.NotUpdated Then
+                            If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded Then
                                 If Not DoUpdateDB() Then
                                     Return LoginResult.Close
                                 End If
@@ -157,7 +157,7 @@ Namespace CreditorClaims
                         End If
                     Case OBVEVO.WorkContext.StatusRegistred.IsSupportedExpired, _
                     OBVEVO.WorkContext.StatusRegistred.NotSupported
-                        If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.NotUpdated Then
+                        If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded Then
                             If Not DoUpdateDB() Then
                                 Return LoginResult.Close
                             End If
@@ -534,7 +534,7 @@ Namespace CreditorClaims
             If System.Configuration.ConfigurationManager.AppSettings("do-not-optimize-db-on-start") Is Nothing Then
 
                 ' при определенных условиях производится оптимизация базы данных
-                If WorkspaceState.GetStatusDB(True) = DB.StatusDB.Ok AndAlso DB.GConnectionType = DB.DBConnectionType.ACCESS Then
+                If WorkspaceState.GetStatusDB(True) = DB.StatusDB.Ok AndAlso DB.GConnectionType = DB.DBConnectionType.MSAccess Then
                     If (Not Settings.Instance.IgnoreMaintenanceCheck) AndAlso CheckLicenseRegistrationInfo() Then
 
                         Dim maintBO As New GARTARO.Data.CS.Maintenance.BO.MaintenanceBO(OBVEVO.Data.DB.g_Connection)
@@ -571,7 +571,7 @@ Namespace CreditorClaims
         Private Function BDLoginned() As Boolean
 
             Dim sDBStatus As OBVEVO.Data.DB.StatusDB = WorkspaceState.GetStatusDB(True)
-            Return sDBStatus = OBVEVO.Data.DB.StatusDB.Ok OrElse sDBStatus = OBVEVO.Data.DB.StatusDB.NotUpdated OrElse sDBStatus = OBVEVO.Data.DB.StatusDB.ManagerFalse
+            Return sDBStatus = OBVEVO.Data.DB.StatusDB.Ok OrElse sDBStatus = OBVEVO.Data.DB.StatusDB.UpdateNeeded OrElse sDBStatus = OBVEVO.Data.DB.StatusDB.NewDatabase
 
         End Function
 
@@ -633,7 +633,7 @@ Namespace CreditorClaims
             End If
             _log.InfoFormat("DBType: {0}", dbType)
 
-            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.ACCESS Then
+            If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess Then
                 _log.InfoFormat("DB: {0}", Settings.Instance.AConnectedDBPath)
                 _log.InfoFormat("ReplicaDB: {0}", Settings.Instance.AReplicaDBPath)
             Else

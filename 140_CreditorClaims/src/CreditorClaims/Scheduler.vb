@@ -120,7 +120,7 @@ Public Class TaskScheduler
     ''' other form is active. MessagesUpdateTask calls this from its worker thread.
     ''' </summary>
     Public Sub ScheduleCheckTasks()
-        If DB.GConnectionType = DB.DBConnectionType.dbctSQLServer Then
+        If DB.GConnectionType = DB.DBConnectionType.PostgreSQL Then
             For Each f As Form In Application.OpenForms
                 If f.[GetType]().Equals(GetType(MainForm2)) AndAlso f.OwnedForms IsNot Nothing AndAlso f.OwnedForms.Any() AndAlso
                    Form.ActiveForm IsNot Nothing AndAlso Not Form.ActiveForm.Equals(f) Then
@@ -290,7 +290,7 @@ Public Class DatabaseCheckTask
     End Sub
 
     Protected Overrides Sub DoWork()
-        If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.dbctAccess AndAlso
+        If DB.GetConnectionType(DB.g_Connection) = DB.DBConnectionType.MSAccess AndAlso
            Not IO.File.Exists(Settings.Instance.AConnectedDBPath) Then
             ' The global connection is dropped before the prompt; OK carries on without it, Cancel
             ' exits.

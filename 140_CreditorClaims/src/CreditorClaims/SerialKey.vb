@@ -289,7 +289,7 @@ Friend Class LicenseManager2
           profile.ContractNumber = response.ContractNumber
           licenses(index) = New LicenseInfo(profile.LastName, profile.MiddleName, profile.FirstName, profile.RegistrarName, profile.KeyDate, True, response.MaxDebtors, profile.SupportKeyDate, profile.TerminalCount, profile.ElrolorNumber, profile.ContractNumber)
           With licenses(index)
-            If OBVEVO.Data.DB.GetStatusDB() = OBVEVO.Data.DB.StatusDB.Connected Then
+            If OBVEVO.Data.DB.GetStatusDB() = OBVEVO.Data.DB.StatusDB.Ok Then
               licenses(index).Login = OBVEVO.Data.BO.ManagerBO.CreateManagerRecord(.FirstName, .MiddleName, .LastName, .ElrolorNumber, (.MaxDebtors > 0)).login
             End If
           End With

@@ -30,7 +30,7 @@ Public Class WorkModeDialog
         ' This flag is Shared, so after the first dialog is built it stays True for every caller.
         ManagersLoaded = True
         ' Starting with a new database is allowed only while the workspace status is Registration.
-        If Not WorkspaceState.GetStatusDB(True) = StatusDB.Registration Then
+        If Not WorkspaceState.GetStatusDB(True) = StatusDB.NewDatabase Then
             btnRegistration.Enabled = False
         End If
         GoogleAnalytics.Instance().SendScreen(Text)

@@ -953,7 +953,7 @@ Namespace CreditorClaims
             Dim dbAppVersion As AMAVersion = WorkspaceState.DBVersionApp
             ' The connected database version is read only when the status is UpBase. Otherwise
             ' connectedVersion stays Nothing unless the release scan below sets it.
-            If GetStatusDB(True) = StatusDB.UpBase Then
+            If GetStatusDB(True) = StatusDB.Ok Then
                 connectedVersion = ConnectedDBVersion
             End If
 

@@ -233,17 +233,17 @@ Namespace OBVEVO.ServiceAdmin
 
             ' The item must be a boxed StatusDB; any other type fails this cast.
             Select Case CType(item, StatusDB)
-                Case StatusDB.error_open
+                Case StatusDB.ConnectionError
                     Return ErrorOpenTemplate
-                Case StatusDB.NewDb
+                Case StatusDB.NewDatabase
                     Return NewTemplate
                 Case StatusDB.Ok
                     Return OkTemplate
-                Case StatusDB.PGWrongPassword
+                Case StatusDB.WrongCredentials
                     Return PGWrongPasswordTemplate
-                Case StatusDB.PGCannotAccess
+                Case StatusDB.NoAccess
                     Return PGCannotAccessTemplate
-                Case StatusDB.Old
+                Case StatusDB.UpdateNeeded
                     Return OldTemplate
                 Case StatusDB.NotExist
                     Return NotExistTemplate

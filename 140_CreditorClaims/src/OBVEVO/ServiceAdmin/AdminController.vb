@@ -53,9 +53,9 @@ Namespace OBVEVO.ServiceAdmin
             Dim status As StatusDB = WorkspaceState.GetStatusDB(False)
             ' While data is being moved, WaitConnect does not count as ready. This disables
             ' compaction and restore, and the key manager too unless an update is pending.
-            Dim isWaitConnect As Boolean = status = StatusDB.WaitConnect AndAlso (Not AdminState.IsMoveData)
-            Dim isUpdate As Boolean = status = StatusDB.Update
-            Dim isReadyData As Boolean = (status <> StatusDB.ErrorDB) AndAlso (status <> StatusDB.NotDB)
+            Dim isWaitConnect As Boolean = status = StatusDB.Ok AndAlso (Not AdminState.IsMoveData)
+            Dim isUpdate As Boolean = status = StatusDB.UpdateNeeded
+            Dim isReadyData As Boolean = (status <> StatusDB.ConnectionError) AndAlso (status <> StatusDB.NotExist)
 
             ' Commands not listed in a branch, and any licence status not listed here, fall
             ' through to the final Return True.
@@ -164,7 +164,7 @@ Namespace OBVEVO.ServiceAdmin
                 "Рекомендуем сохранить ее в надежном месте.")
                 ' Backup path and date are written to the database only when the status is
                 ' WaitConnect. In any other state the backup file exists but is not recorded.
-                If WorkspaceState.GetStatusDB(True) = StatusDB.WaitConnect Then
+                If WorkspaceState.GetStatusDB(True) = StatusDB.Ok Then
                     SystemBO.SetSystemTableValue("PATHBACKUP", eEfrsbSetting.TextBoxPathZip.Text)
                     ' Stored as text formatted with the ru-RU culture, independent of the
                     ' machine's regional settings.
@@ -177,7 +177,7 @@ Namespace OBVEVO.ServiceAdmin
         Public Sub DoUpdateDB()
             ' The program is launched only when the update reported success and the status has
             ' actually left Update.
-            If (DoUpdateDB(AdminState.AdminForm) AndAlso WorkspaceState.GetStatusDB(True) <> StatusDB.Update) Then
+            If (DoUpdateDB(AdminState.AdminForm) AndAlso WorkspaceState.GetStatusDB(True) <> StatusDB.UpdateNeeded) Then
                 RunAMA()
             Else
                 DoRefresh()
@@ -195,35 +195,35 @@ Namespace OBVEVO.ServiceAdmin
             ' Used only in the error message: the Access file path, or the PostgreSQL database
             ' name with a "PostgreSQL\" prefix. IIf evaluates both branches whatever the
             ' connection type.
-            Dim dbSource As String = CType(IIf(DB.GetConnectionType(DB.g_Connection) = DBConnectionType.Ole, Settings.Instance.AConnectedDBPath, "PostgreSQL\" + Settings.Instance.PGDBName), String)
+            Dim dbSource As String = CType(IIf(DB.GetConnectionType(DB.g_Connection) = DBConnectionType.MSAccess, Settings.Instance.AConnectedDBPath, "PostgreSQL\" + Settings.Instance.PGDBName), String)
 
             Dim status As StatusDB = WorkspaceState.GetStatusDB(True)
-            If status = StatusDB.ErrorDB Then
+            If status = StatusDB.ConnectionError Then
                 Alert.Warning(troller, "Невозможно открыть базу данных:" & vbNewLine & dbSource)
                 Return False
-            ElseIf status = StatusDB.NotDB Then
+            ElseIf status = StatusDB.NotExist Then
                 Alert.Warning(troller, "База данных не найдена")
                 Return False
-            ElseIf status = StatusDB.WaitConnect Then
+            ElseIf status = StatusDB.Ok Then
                 Alert.Info(troller, "Обновление не требуется")
                 Return False
             ElseIf status = StatusDB.OldVersion Then
                 Alert.Warning(troller, "Вы пытаетесь подключиться к новой базе данных из старой версии программы!" & vbNewLine & "Необходимо обновить программу")
                 Return False
-            ElseIf status = StatusDB.Update Then
+            ElseIf status = StatusDB.UpdateNeeded Then
 
                 If Settings.Instance.IsLocalDB Then
                     Alert.Info(troller, "Перед обновлением необходимо перейти в основной режим.")
                     ' True only while the status is still Update. The instance DoUpdateDB then
                     ' refreshes instead of launching the program.
-                    Return WorkspaceState.GetStatusDB(True) = StatusDB.Update
+                    Return WorkspaceState.GetStatusDB(True) = StatusDB.UpdateNeeded
                 End If
 
                 'проверка рабочих баз
                 Try
                     ' The replica check runs only for Access connections and reads only the first
                     ' ReplicaBase row.
-                    If DB.GetConnectionType(DB.g_Connection) = DBConnectionType.Ole Then
+                    If DB.GetConnectionType(DB.g_Connection) = DBConnectionType.MSAccess Then
                         Dim com As IDbCommand = DB.g_Connection.CreateCommand()
                         com.CommandText = "Select replica_id, replicaBase_Count From ReplicaBase"
                         Using Reader As IDataReader = com.ExecuteReader()
@@ -250,7 +250,7 @@ Namespace OBVEVO.ServiceAdmin
                                 Else
                                     ' Declining leaves the database untouched. The result reports
                                     ' whether an update is still pending.
-                                    Return WorkspaceState.GetStatusDB(True) = StatusDB.Update
+                                    Return WorkspaceState.GetStatusDB(True) = StatusDB.UpdateNeeded
                                 End If
                             End If
                         End Using
@@ -282,7 +282,7 @@ Namespace OBVEVO.ServiceAdmin
                     ' On PostgreSQL the update is not started unless the user passes the
                     ' permission check. The message names superuser or owner rights on tables,
                     ' views and sequences.
-                    If DB.GetConnectionType(DB.g_Connection) = DBConnectionType.Pg Then
+                    If DB.GetConnectionType(DB.g_Connection) = DBConnectionType.PostgreSQL Then
 
                         Dim currentuser As String = Settings.Instance.PGDBUser
                         Dim dbname As String = Settings.Instance.PGDBName
@@ -343,10 +343,10 @@ Namespace OBVEVO.ServiceAdmin
 
             ' Success is judged by the database status after the wizard, not by the wizard's
             ' dialog result. User names are reloaded only on success.
-            If (WorkspaceState.GetStatusDB(True) = StatusDB.WaitConnect) Then
+            If (WorkspaceState.GetStatusDB(True) = StatusDB.Ok) Then
                 Launcher.LoadUserNames()
             End If
-            Return WorkspaceState.GetStatusDB(True) = StatusDB.WaitConnect
+            Return WorkspaceState.GetStatusDB(True) = StatusDB.Ok
         End Function
 
         Public Sub DoResetDefault()
@@ -367,7 +367,7 @@ Namespace OBVEVO.ServiceAdmin
                     Settings.Instance.RestoreMachineSettings()
                     ' Rollback restores the storage folder first, then the database path through
                     ' SetDB, which closes the connection and reloads settings.
-                    If WorkspaceState.GetStatusDB(True) = StatusDB.ErrorDB Then
+                    If WorkspaceState.GetStatusDB(True) = StatusDB.ConnectionError Then
                         Alert.Warning(AdminState.AdminForm, (String.Format("Не удалось открыть базу данных '{0}'", Path.GetFileName(Settings.Instance.ADBPath))))
                         Settings.Instance.SetFMRoot(CurrentPathFM)
                         SetDB(CurrentPath)
@@ -422,7 +422,7 @@ Namespace OBVEVO.ServiceAdmin
 
         Public Sub DoCompactDB()
             ' Only Access (Ole) databases can be compacted here.
-            If DB.GConnectionType <> DBConnectionType.Ole Then
+            If DB.GConnectionType <> DBConnectionType.MSAccess Then
                 Alert.Warning(AdminState.AdminForm, "Помощник арбитражного управляющего поддерживает только сжатие баз данных MS Access, для сжатия других баз данных обратитесь к системному администратору.")
                 Return
             End If
@@ -499,7 +499,7 @@ Namespace OBVEVO.ServiceAdmin
                 CurrentPath = Settings.Instance.ADBPath
                 Try
                     SetDB(openFileDlgLoc.FileName)
-                    If WorkspaceState.GetStatusDB(True) = StatusDB.ErrorDB Then
+                    If WorkspaceState.GetStatusDB(True) = StatusDB.ConnectionError Then
                         Alert.Warning(AdminState.AdminForm, String.Format("Не удалось открыть базу данных '{0}'", Path.GetFileName(openFileDlgLoc.FileName)))
                         ' Reverts to the previous file when the chosen one fails to open.
                         SetDB(CurrentPath)

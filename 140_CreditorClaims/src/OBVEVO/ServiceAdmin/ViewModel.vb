@@ -294,19 +294,19 @@ Public Class StatusDBSelector
 		Dim userDBStatus = CType(item, StatusDB)
 
         Select Case userDBStatus
-            Case StatusDB.Error
+            Case StatusDB.ConnectionError
                 Return ErrorOpenTemplate
-            Case StatusDB.IsNew
+            Case StatusDB.NewDatabase
                 Return NewTemplate
             Case StatusDB.Ok
                 Return OkTemplate
-            Case StatusDB.PG_Wrong_Password
+            Case StatusDB.WrongCredentials
                 Return PGWrongPasswordTemplate
-            Case StatusDB.PG_Cannot_Access
+            Case StatusDB.NoAccess
                 Return PGCannotAccessTemplate
-            Case StatusDB.Old
+            Case StatusDB.UpdateNeeded
                 Return OldTemplate
-            Case StatusDB.IsNotExist
+            Case StatusDB.NotExist
                 Return NotExistTemplate
             Case Else
                 ' A StatusDB member added later needs its own template property and a case here,
