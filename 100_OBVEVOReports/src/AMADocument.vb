@@ -62,7 +62,7 @@ Public Class AMADocument
         Dim md5sum As String = Util.MD5SUM(binFile)
 
         DocumentMetaInfo._log.DebugFormat(" - md5 file: {0}", md5sum)
-        DocumentMetaInfo._log.DebugFormat(" - md5 db:   {0}", DBCommon.SafeDBValue(Me._doc, "checksumm", DBTypeEnum.StringType))
+        DocumentMetaInfo._log.DebugFormat(" - md5 db:   {0}", DBCommon.SafeDBValue(Me._doc, "checksumm", DBTypeEnum.String))
 
         ' A null, empty or different stored checksum forces a rescan of the templates.
         ' Otherwise the element and field keys cached on the row are used as they are.

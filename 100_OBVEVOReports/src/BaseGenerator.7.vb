@@ -52,24 +52,24 @@ Partial Public MustInherit Class BaseGenerator
                         ' duplicates are skipped.
                         If ReportParams.Tables(0).Select(String.Format("param_id='{0}'", HeaderRow.param_id)).Length = 0 Then
                             Dim newRow As ParamsDS.ParamsRow = ReportParams.Params.NewParamsRow
-                            SetDbValue(newRow, "param_id", Util.FormatGuid(HeaderRow.param_id), DBTypeEnum.GuidType)
+                            SetDbValue(newRow, "param_id", Util.FormatGuid(HeaderRow.param_id), DBTypeEnum.Guid)
                             ' The copied row is re-owned by the current document rather than
                             ' the header document, so it is handled exactly like the report's
                             ' own parameters.
-                            SetDbValue(newRow, "document_id", Util.FormatGuid(DocumentID), DBTypeEnum.GuidType)
-                            SetDbValue(newRow, "name", HeaderRow.name, DBTypeEnum.StringType)
-                            SetDbValue(newRow, "type", HeaderRow.type, DBTypeEnum.ObjectType)
-                            SetDbValue(newRow, "datasource", HeaderRow.datasource, DBTypeEnum.StringType)
-                            SetDbValue(newRow, "dataname", HeaderRow.dataname, DBTypeEnum.StringType)
-                            SetDbValue(newRow, "visible", HeaderRow.visible, DBTypeEnum.BooleanType)
+                            SetDbValue(newRow, "document_id", Util.FormatGuid(DocumentID), DBTypeEnum.Guid)
+                            SetDbValue(newRow, "name", HeaderRow.name, DBTypeEnum.String)
+                            SetDbValue(newRow, "type", HeaderRow.type, DBTypeEnum.String)
+                            SetDbValue(newRow, "datasource", HeaderRow.datasource, DBTypeEnum.String)
+                            SetDbValue(newRow, "dataname", HeaderRow.dataname, DBTypeEnum.String)
+                            SetDbValue(newRow, "visible", HeaderRow.visible, DBTypeEnum.Boolean)
 
                             ' The parent ids are copied only when present. Otherwise they stay
                             ' DBNull in the new row.
                             If Not HeaderRow.Isparent_idNull Then
-                                SetDbValue(newRow, "parent_id", Util.FormatGuid(HeaderRow.parent_id), DBTypeEnum.GuidType)
+                                SetDbValue(newRow, "parent_id", Util.FormatGuid(HeaderRow.parent_id), DBTypeEnum.Guid)
                             End If
                             If Not HeaderRow.Isparent_action_idNull Then
-                                SetDbValue(newRow, "parent_action_id", Util.FormatGuid(HeaderRow.parent_action_id), DBTypeEnum.GuidType)
+                                SetDbValue(newRow, "parent_action_id", Util.FormatGuid(HeaderRow.parent_action_id), DBTypeEnum.Guid)
                             End If
 
                             ReportParams.Params.AddParamsRow(newRow)

@@ -818,8 +818,8 @@ Namespace OBVEVO.Interop
 
                     cr.include = True
 
-                    DBCommon.SetDbValue(cr, "number_line", Util.GetIntRegex(li.ItemNumber), DBCommon.DBTypeEnum.Int)
-                    DBCommon.SetDbValue(cr, "claim_no", li.ClaimNumber, DBCommon.DBTypeEnum.Int)
+                    DBCommon.SetDbValue(cr, "number_line", Util.GetIntRegex(li.ItemNumber), DBCommon.DBTypeEnum.Integer)
+                    DBCommon.SetDbValue(cr, "claim_no", li.ClaimNumber, DBCommon.DBTypeEnum.Integer)
                     DBCommon.SetDbValue(cr, "date_in", Parser.GetData(li.RegisterEntryDate), DBCommon.DBTypeEnum.Date)
                     DBCommon.SetDbValue(cr, "claim", li.ClaimBasisDocument, DBCommon.DBTypeEnum.String)
                     DBCommon.SetDbValue(cr, "claim_date", Parser.GetData(li.ClaimOriginDate), DBCommon.DBTypeEnum.Date)
@@ -1037,8 +1037,8 @@ Namespace OBVEVO.Interop
                     DBCommon.SetDbValue(cr3, "perc_rate", CDec(li.InterestRate), DBCommon.DBTypeEnum.Currency)
                     DBCommon.SetDbValue(cr3, "perc_period", li.InterestPeriod, DBCommon.DBTypeEnum.String)
 
-                    DBCommon.SetDbValue(cr3, "number_line", Util.GetIntRegex(li.ItemNumber), DBCommon.DBTypeEnum.Int)
-                    DBCommon.SetDbValue(cr3, "claim_no", li.InterestClaimNumber, DBCommon.DBTypeEnum.Int)
+                    DBCommon.SetDbValue(cr3, "number_line", Util.GetIntRegex(li.ItemNumber), DBCommon.DBTypeEnum.Integer)
+                    DBCommon.SetDbValue(cr3, "claim_no", li.InterestClaimNumber, DBCommon.DBTypeEnum.Integer)
                     DBCommon.SetDbValue(cr3, "claim_sum", li.InterestClaimAmount, DBCommon.DBTypeEnum.Currency)
                     DBCommon.SetDbValue(cr3, "reason", li.ClaimBasisDocument, DBCommon.DBTypeEnum.String)
                     DBCommon.SetDbValue(cr3, "note", li.ChangeMark, DBCommon.DBTypeEnum.String)
@@ -1205,7 +1205,7 @@ Namespace OBVEVO.Interop
                     ' The pledge row goes into the creditor's dataset, not into the claim's
                     ' dataset ds2.
                     Dim cr As CreditorDataSet.CreditorClaimPawnRow = BO.CreditorClaimPawnBO.NewCreditorClaimPawnRow(ds)
-                    DBCommon.SetDbValue(cr, "number_line", Util.GetIntRegex(li.ItemNumber), DBCommon.DBTypeEnum.Int)
+                    DBCommon.SetDbValue(cr, "number_line", Util.GetIntRegex(li.ItemNumber), DBCommon.DBTypeEnum.Integer)
                     ' Unlike the claim tables, the raw date text is passed here, without
                     ' Parser.GetData.
                     DBCommon.SetDbValue(cr, "date_in", li.RegisterEntryDate, DBCommon.DBTypeEnum.Date)
@@ -1305,7 +1305,7 @@ Namespace OBVEVO.Interop
                     If error_str.Length = 0 Then
 
                         Dim cr2 As CreditorDataSet.CreditorClaimHistoryRow = BO.CreditorClaimHistoryBO.NewCreditorClaimHistoryRow(ds2)
-                        DBCommon.SetDbValue(cr2, "number_line", Util.GetIntRegex(li2.ItemNumber), DBCommon.DBTypeEnum.Int)
+                        DBCommon.SetDbValue(cr2, "number_line", Util.GetIntRegex(li2.ItemNumber), DBCommon.DBTypeEnum.Integer)
                         DBCommon.SetDbValue(cr2, "sum_paid", li2.ClaimAmount, DBCommon.DBTypeEnum.Currency)
                         DBCommon.SetDbValue(cr2, "date_paid", li2.RepaymentDate, DBCommon.DBTypeEnum.Date)
                         DBCommon.SetDbValue(cr2, "date_in", li2.RegisterEntryDate, DBCommon.DBTypeEnum.Date)
@@ -1413,7 +1413,7 @@ Namespace OBVEVO.Interop
 
 
                     Dim cr2 As CreditorDataSet.CreditorClaimHistoryRow = BO.CreditorClaimHistoryBO.NewCreditorClaimHistoryRow(ds2)
-                    DBCommon.SetDbValue(cr2, "number_line", Util.GetIntRegex(li.ItemNumber), DBCommon.DBTypeEnum.Int)
+                    DBCommon.SetDbValue(cr2, "number_line", Util.GetIntRegex(li.ItemNumber), DBCommon.DBTypeEnum.Integer)
                     DBCommon.SetDbValue(cr2, "sum_paid", li.ClaimAmount, DBCommon.DBTypeEnum.Currency)
                     DBCommon.SetDbValue(cr2, "date_paid", li.RepaymentDate, DBCommon.DBTypeEnum.Date)
                     DBCommon.SetDbValue(cr2, "date_in", li.RegisterEntryDate, DBCommon.DBTypeEnum.Date)

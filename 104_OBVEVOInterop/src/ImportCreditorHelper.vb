@@ -361,9 +361,9 @@ end2:
 
             If (numberpassport <> String.Empty OrElse givenpassport <> String.Empty OrElse seriespassport <> String.Empty) Then
                 DBCommon.SetDbValue(contactrow, "passport_id", Common.Util.FormatGuid(BO.AccountCategoryBO.PassportID), DBCommon.DBTypeEnum.Guid)
-                DBCommon.SetDbValue(contactrow, "passport_number", numberpassport, DBCommon.DBTypeEnum.Varchar)
-                DBCommon.SetDbValue(contactrow, "passport_given", givenpassport, DBCommon.DBTypeEnum.Varchar)
-                DBCommon.SetDbValue(contactrow, "passport_series", seriespassport, DBCommon.DBTypeEnum.Varchar)
+                DBCommon.SetDbValue(contactrow, "passport_number", numberpassport, DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(contactrow, "passport_given", givenpassport, DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(contactrow, "passport_series", seriespassport, DBCommon.DBTypeEnum.String)
             Else
                 result.Append("    Паспортные данные не найдены или заполнены неправильно. Добавьте их вручную на форме свойств контрагента.")
                 result.Append(Environment.NewLine)
@@ -373,22 +373,22 @@ end2:
         End If
 
         If importdata.NoticeAddress <> String.Empty Then
-            DBCommon.SetDbValue(contactrow, "post_index2", Common.Parser.GetPostIndex(importdata.NoticeAddress), DBCommon.DBTypeEnum.Varchar)
-            DBCommon.SetDbValue(contactrow, "a_address2", Common.Parser.GetAddress(importdata.NoticeAddress), DBCommon.DBTypeEnum.Varchar)
-            DBCommon.SetDbValue(contactrow, "city2", Common.Parser.GetCity(importdata.NoticeAddress), DBCommon.DBTypeEnum.Varchar)
-            DBCommon.SetDbValue(contactrow, "region2", Common.Parser.GetRegion(importdata.NoticeAddress), DBCommon.DBTypeEnum.Varchar)
-            DBCommon.SetDbValue(contactrow, "phone", Common.Parser.GetPhone(importdata.NoticeAddress), DBCommon.DBTypeEnum.Varchar)
+            DBCommon.SetDbValue(contactrow, "post_index2", Common.Parser.GetPostIndex(importdata.NoticeAddress), DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(contactrow, "a_address2", Common.Parser.GetAddress(importdata.NoticeAddress), DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(contactrow, "city2", Common.Parser.GetCity(importdata.NoticeAddress), DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(contactrow, "region2", Common.Parser.GetRegion(importdata.NoticeAddress), DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(contactrow, "phone", Common.Parser.GetPhone(importdata.NoticeAddress), DBCommon.DBTypeEnum.String)
         End If
 
         If importdata.LegalAddress <> String.Empty Then
-            DBCommon.SetDbValue(contactrow, "post_index", Common.Parser.GetPostIndex(importdata.LegalAddress), DBCommon.DBTypeEnum.Varchar)
-            DBCommon.SetDbValue(contactrow, "a_address", Common.Parser.GetAddress(importdata.LegalAddress), DBCommon.DBTypeEnum.Varchar)
-            DBCommon.SetDbValue(contactrow, "city", Common.Parser.GetCity(importdata.LegalAddress), DBCommon.DBTypeEnum.Varchar)
-            DBCommon.SetDbValue(contactrow, "region1", Common.Parser.GetRegion(importdata.LegalAddress), DBCommon.DBTypeEnum.Varchar)
+            DBCommon.SetDbValue(contactrow, "post_index", Common.Parser.GetPostIndex(importdata.LegalAddress), DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(contactrow, "a_address", Common.Parser.GetAddress(importdata.LegalAddress), DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(contactrow, "city", Common.Parser.GetCity(importdata.LegalAddress), DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(contactrow, "region1", Common.Parser.GetRegion(importdata.LegalAddress), DBCommon.DBTypeEnum.String)
         End If
 
         If importdata.Director <> String.Empty Then
-            DBCommon.SetDbValue(contactrow, "director", importdata.Director, DBCommon.DBTypeEnum.Varchar)
+            DBCommon.SetDbValue(contactrow, "director", importdata.Director, DBCommon.DBTypeEnum.String)
         End If
 
         If importdata.BankDetails <> String.Empty Then

@@ -75,13 +75,13 @@ Namespace OBVEVO.Interop.KmImport
             NewItem.group_id = _GroupID
             NewItem.comment = item.Comment
             NewItem.name = item.Name
-            DBCommon.SetDbValue(NewItem, "price_balance", item.PriceBalance.ToString(), DBCommon.DBTypeEnum.D)
+            DBCommon.SetDbValue(NewItem, "price_balance", item.PriceBalance.ToString(), DBCommon.DBTypeEnum.Currency)
             ' A zero count leaves quantity unset instead of storing 0. Negative counts never get
             ' here, because Check rejects them.
             If item.Count > 0 Then
-                DBCommon.SetDbValue(NewItem, "quantity", item.Count, DBCommon.DBTypeEnum.I)
+                DBCommon.SetDbValue(NewItem, "quantity", item.Count, DBCommon.DBTypeEnum.Integer)
             End If
-            DBCommon.SetDbValue(NewItem, "price_permanent", item.PricePermanent.ToString(), DBCommon.DBTypeEnum.D)
+            DBCommon.SetDbValue(NewItem, "price_permanent", item.PricePermanent.ToString(), DBCommon.DBTypeEnum.Currency)
             NewItem.valuta = item.CountUnit
             NewItem.inventory_number = item.InventoryNumber
 

@@ -501,7 +501,7 @@ Public Class MailOutController
         Try
             Dim ds As MailOutDS = MailOutBO.GetById(mailOutId)
             Dim row As MailOutDS.MailOutRow = ds.MailOut.FindBymail_id(mailOutId)
-            DBCommon.SetDbValue(row, "russian_post_comment", comment, DBCommon.DBTypeEnum.NString)
+            DBCommon.SetDbValue(row, "russian_post_comment", comment, DBCommon.DBTypeEnum.String)
             MailOutBO.Update(ds)
         Catch ex As Exception
             log.ErrorFormat("Ошибка при добавлении комментария для исходящего: {0}", ex)
@@ -791,10 +791,10 @@ Public Class MailOutController
             Dim ds As New MailRegistryDS
             Dim row As MailRegistryDS.MailRegistryRow = MailRegistryBO.NewMailRegistryRow(ds)
             Dim registryNumber As Long = MailRegistryBO.GetNextRegistryNumber(AMAState.ManProcId)
-            DBCommon.SetDbValue(row, "registry_name", "Реестр исходящей корреспонденции", DBCommon.DBTypeEnum.NString)
+            DBCommon.SetDbValue(row, "registry_name", "Реестр исходящей корреспонденции", DBCommon.DBTypeEnum.String)
             DBCommon.SetDbValue(row, "registry_number", registryNumber, DBCommon.DBTypeEnum.Integer)
             DBCommon.SetDbValue(row, "send_date", Now.Date, DBCommon.DBTypeEnum.Date)
-            DBCommon.SetDbValue(row, "notes", String.Empty, DBCommon.DBTypeEnum.NString)
+            DBCommon.SetDbValue(row, "notes", String.Empty, DBCommon.DBTypeEnum.String)
             DBCommon.SetDbValue(row, "mail_count", idList.Count, DBCommon.DBTypeEnum.Integer)
             DBCommon.SetDbValue(row, "manproc_id", Util.FormatGuid(AMAState.ManProcId), DBCommon.DBTypeEnum.Guid)
             AccessInspector.SetRowAuthor(row, ManagerProcedureForms.AmaState.CurrentManager, True, ManagerProcedureForms.AmaState.CurrentManager)

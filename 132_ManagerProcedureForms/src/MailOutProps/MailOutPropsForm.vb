@@ -211,7 +211,7 @@ Partial Public Class MailOutPropsForm
             ' Selecting an incoming letter makes it the reply target and copies its sender as the
             ' recipient.
             mg_ReplyId = DBCommon.GuidDBValue(mailRow, "mail_id")
-            linkRecipient.txtText.Text = DBCommon.StringDBValue(mailRow, "sender", DBCommon.DBTypeEnum.TString)
+            linkRecipient.txtText.Text = DBCommon.StringDBValue(mailRow, "sender", DBCommon.DBTypeEnum.String)
 
             If TypeOf mailRow Is MailDS.MailInRow Then
                 Dim mailInRow As MailDS.MailInRow = CType(mailRow, MailDS.MailInRow)
@@ -285,30 +285,30 @@ Partial Public Class MailOutPropsForm
             End If
 
 
-            DBCommon.SetDbValue(mo_MailOutRow, "manproc_id", Util.FormatGuid(mg_ManProcId), DBCommon.DBTypeEnum.TGuid)
+            DBCommon.SetDbValue(mo_MailOutRow, "manproc_id", Util.FormatGuid(mg_ManProcId), DBCommon.DBTypeEnum.Guid)
             ' The next free number for the procedure is used. Copies get a new number too.
-            DBCommon.SetDbValue(mo_MailOutRow, "mail_number", MailOutBO.GetNextMailNumber(mg_ManProcId, Nothing), DBCommon.DBTypeEnum.TString)
+            DBCommon.SetDbValue(mo_MailOutRow, "mail_number", MailOutBO.GetNextMailNumber(mg_ManProcId, Nothing), DBCommon.DBTypeEnum.String)
 
-            DBCommon.SetDbValue(mo_MailOutRow, "type_request", CStr(mg_TypeRequest), DBCommon.DBTypeEnum.TInteger)
+            DBCommon.SetDbValue(mo_MailOutRow, "type_request", CStr(mg_TypeRequest), DBCommon.DBTypeEnum.Integer)
 
-            DBCommon.SetDbValue(mo_MailOutRow, "document_name", mg_DocumentName, DBCommon.DBTypeEnum.TString)
-            DBCommon.SetDbValue(mo_MailOutRow, "sender", String.Empty, DBCommon.DBTypeEnum.TString)
-            DBCommon.SetDbValue(mo_MailOutRow, "sender_address", String.Empty, DBCommon.DBTypeEnum.TString)
+            DBCommon.SetDbValue(mo_MailOutRow, "document_name", mg_DocumentName, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mo_MailOutRow, "sender", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mo_MailOutRow, "sender_address", String.Empty, DBCommon.DBTypeEnum.String)
             ' The send date defaults to today.
-            DBCommon.SetDbValue(mo_MailOutRow, "send_date", DateTime.Now.ToShortDateString, DBCommon.DBTypeEnum.TDate)
-            DBCommon.SetDbValue(mo_MailOutRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.TDate)
-            DBCommon.SetDbValue(mo_MailOutRow, "is_return", CStr(False), DBCommon.DBTypeEnum.TBoolean)
-            DBCommon.SetDbValue(mo_MailOutRow, "post_track_number", String.Empty, DBCommon.DBTypeEnum.TString)
+            DBCommon.SetDbValue(mo_MailOutRow, "send_date", DateTime.Now.ToShortDateString, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(mo_MailOutRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(mo_MailOutRow, "is_return", CStr(False), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(mo_MailOutRow, "post_track_number", String.Empty, DBCommon.DBTypeEnum.String)
             ' Guid.Empty here means no postal expense is registered yet.
-            DBCommon.SetDbValue(mo_MailOutRow, "transaction_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.TGuid)
+            DBCommon.SetDbValue(mo_MailOutRow, "transaction_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.Guid)
 
-            DBCommon.SetDbValue(mo_MailOutRow, "include_report", CStr(False), DBCommon.DBTypeEnum.TBoolean)
-            DBCommon.SetDbValue(mo_MailOutRow, "include_report_other_data", CStr(False), DBCommon.DBTypeEnum.TBoolean)
-            DBCommon.SetDbValue(mo_MailOutRow, "notes", String.Empty, DBCommon.DBTypeEnum.TString)
-            DBCommon.SetDbValue(mo_MailOutRow, "report_string", String.Empty, DBCommon.DBTypeEnum.TString)
-            DBCommon.SetDbValue(mo_MailOutRow, "russian_post_comment", String.Empty, DBCommon.DBTypeEnum.TString)
-            DBCommon.SetDbValue(mo_MailOutRow, "mail_registry_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.TGuid)
-            DBCommon.SetDbValue(mo_MailOutRow, "reply_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.TGuid)
+            DBCommon.SetDbValue(mo_MailOutRow, "include_report", CStr(False), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(mo_MailOutRow, "include_report_other_data", CStr(False), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(mo_MailOutRow, "notes", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mo_MailOutRow, "report_string", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mo_MailOutRow, "russian_post_comment", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mo_MailOutRow, "mail_registry_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(mo_MailOutRow, "reply_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.Guid)
 
             mo_mailOutDO.MailOut.AddMailOutRow(mo_MailOutRow)
 
@@ -383,7 +383,7 @@ Partial Public Class MailOutPropsForm
             If mg_ReplyId = Guid.Empty Then
                 mg_ReplyId = IIf(Not mo_MailOutRow.Isreply_idNull, mo_MailOutRow.reply_id, Guid.Empty)
             End If
-            DBCommon.SetDbValue(mo_MailOutRow, "reply_id", Util.FormatGuid(mg_ReplyId), DBCommon.DBTypeEnum.TGuid)
+            DBCommon.SetDbValue(mo_MailOutRow, "reply_id", Util.FormatGuid(mg_ReplyId), DBCommon.DBTypeEnum.Guid)
 
             'находим входящую корреспонденцию по id входящего
             mo_MailInDO = MailInBO.GetByManProcIdAndMailId(mg_ManProcId, mg_ReplyId)
@@ -689,28 +689,28 @@ Partial Public Class MailOutPropsForm
 
         'Validate
         If ValidateForm() Then
-            DBCommon.SetDbValue(mo_MailOutRow, "mail_number", txtMailNumber.Text, DBCommon.DBTypeEnum.TString)
-            DBCommon.SetDbValue(mo_MailOutRow, "type_request", CStr(comboTypeRequest.SelectedValue), DBCommon.DBTypeEnum.TInteger)
-            DBCommon.SetDbValue(mo_MailOutRow, "document_name", txtDocumentName.Text, DBCommon.DBTypeEnum.TString)
-            DBCommon.SetDbValue(mo_MailOutRow, "sender", linkRecipient.txtText.Text, DBCommon.DBTypeEnum.TString)
-            DBCommon.SetDbValue(mo_MailOutRow, "sender_address", txtDeliveryAddress.Text, DBCommon.DBTypeEnum.TString)
+            DBCommon.SetDbValue(mo_MailOutRow, "mail_number", txtMailNumber.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mo_MailOutRow, "type_request", CStr(comboTypeRequest.SelectedValue), DBCommon.DBTypeEnum.Integer)
+            DBCommon.SetDbValue(mo_MailOutRow, "document_name", txtDocumentName.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mo_MailOutRow, "sender", linkRecipient.txtText.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mo_MailOutRow, "sender_address", txtDeliveryAddress.Text, DBCommon.DBTypeEnum.String)
 
             ' Dates that fail validation are stored as null rather than left at their previous
             ' value.
             If Validation.ValidationContext.DateIsValid(mtbSendDate, False) Then
-                DBCommon.SetDbValue(mo_MailOutRow, "send_date", mtbSendDate.Text, DBCommon.DBTypeEnum.TDate)
+                DBCommon.SetDbValue(mo_MailOutRow, "send_date", mtbSendDate.Text, DBCommon.DBTypeEnum.Date)
             Else
                 mo_MailOutRow.Setsend_dateNull()
             End If
             If Validation.ValidationContext.DateIsValid(mtbReceiptDate, False) Then
-                DBCommon.SetDbValue(mo_MailOutRow, "receipt_date", mtbReceiptDate.Text, DBCommon.DBTypeEnum.TDate)
+                DBCommon.SetDbValue(mo_MailOutRow, "receipt_date", mtbReceiptDate.Text, DBCommon.DBTypeEnum.Date)
             Else
-                DBCommon.SetDbValue(mo_MailOutRow, "receipt_date", Nothing, DBCommon.DBTypeEnum.TDate)
+                DBCommon.SetDbValue(mo_MailOutRow, "receipt_date", Nothing, DBCommon.DBTypeEnum.Date)
             End If
             If Validation.ValidationContext.DateIsValid(mtbResponseWaitingDate, False) Then
-                DBCommon.SetDbValue(mo_MailOutRow, "response_waiting_date", mtbResponseWaitingDate.Text, DBCommon.DBTypeEnum.TDate)
+                DBCommon.SetDbValue(mo_MailOutRow, "response_waiting_date", mtbResponseWaitingDate.Text, DBCommon.DBTypeEnum.Date)
             Else
-                DBCommon.SetDbValue(mo_MailOutRow, "response_waiting_date", Nothing, DBCommon.DBTypeEnum.TDate)
+                DBCommon.SetDbValue(mo_MailOutRow, "response_waiting_date", Nothing, DBCommon.DBTypeEnum.Date)
             End If
 
             ir = CType(_replySearchControl.ComboBox.SelectedItem, SelectSearch)
@@ -718,40 +718,40 @@ Partial Public Class MailOutPropsForm
             'При создании исходящего на основе связанности можно поменять связанный вход,
             ' но при редактировании исходящего, на которое ответили входящим, запрещаем его менять
             If Not ir Is Nothing AndAlso Not mb_isReplyOnExistedMailOut Then
-                DBCommon.SetDbValue(mo_MailOutRow, "reply_id", ir.Item("mail_id").ToString(), DBCommon.DBTypeEnum.TGuid)
+                DBCommon.SetDbValue(mo_MailOutRow, "reply_id", ir.Item("mail_id").ToString(), DBCommon.DBTypeEnum.Guid)
             Else
-                DBCommon.SetDbValue(mo_MailOutRow, "reply_id", Nothing, DBCommon.DBTypeEnum.TGuid)
+                DBCommon.SetDbValue(mo_MailOutRow, "reply_id", Nothing, DBCommon.DBTypeEnum.Guid)
             End If
 
-            DBCommon.SetDbValue(mo_MailOutRow, "is_return", cbReturn.Checked.ToString, DBCommon.DBTypeEnum.TBoolean)
-            DBCommon.SetDbValue(mo_MailOutRow, "post_track_number", txtPostTrackNumber.Text, DBCommon.DBTypeEnum.TString)
+            DBCommon.SetDbValue(mo_MailOutRow, "is_return", cbReturn.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(mo_MailOutRow, "post_track_number", txtPostTrackNumber.Text, DBCommon.DBTypeEnum.String)
 
-            DBCommon.SetDbValue(mo_MailOutRow, "include_report", Me.cbInReportMeasures.Checked.ToString, DBCommon.DBTypeEnum.TBoolean)
-            DBCommon.SetDbValue(mo_MailOutRow, "include_report_other_data", Me.cbInReportOtherData.Checked.ToString, DBCommon.DBTypeEnum.TBoolean)
-            DBCommon.SetDbValue(mo_MailOutRow, "include_report_applications", Me.cbInReportApplications.Checked.ToString, DBCommon.DBTypeEnum.TBoolean)
+            DBCommon.SetDbValue(mo_MailOutRow, "include_report", Me.cbInReportMeasures.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(mo_MailOutRow, "include_report_other_data", Me.cbInReportOtherData.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(mo_MailOutRow, "include_report_applications", Me.cbInReportApplications.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
 
             If txtNotes.Text = c_DefaultNotesText Then
-                DBCommon.SetDbValue(mo_MailOutRow, "notes", String.Empty, DBCommon.DBTypeEnum.TString)
+                DBCommon.SetDbValue(mo_MailOutRow, "notes", String.Empty, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(mo_MailOutRow, "notes", txtNotes.Text, DBCommon.DBTypeEnum.TString)
+                DBCommon.SetDbValue(mo_MailOutRow, "notes", txtNotes.Text, DBCommon.DBTypeEnum.String)
             End If
 
             If txtMeasureText.Text = c_DefaultMeasuresText Then
-                DBCommon.SetDbValue(mo_MailOutRow, "report_string", String.Empty, DBCommon.DBTypeEnum.TString)
+                DBCommon.SetDbValue(mo_MailOutRow, "report_string", String.Empty, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(mo_MailOutRow, "report_string", txtMeasureText.Text, DBCommon.DBTypeEnum.TString)
+                DBCommon.SetDbValue(mo_MailOutRow, "report_string", txtMeasureText.Text, DBCommon.DBTypeEnum.String)
             End If
 
             If txtMailOutComment.Text = c_DefaultMailOutComment Then
-                DBCommon.SetDbValue(mo_MailOutRow, "russian_post_comment", String.Empty, DBCommon.DBTypeEnum.TString)
+                DBCommon.SetDbValue(mo_MailOutRow, "russian_post_comment", String.Empty, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(mo_MailOutRow, "russian_post_comment", txtMailOutComment.Text, DBCommon.DBTypeEnum.TString)
+                DBCommon.SetDbValue(mo_MailOutRow, "russian_post_comment", txtMailOutComment.Text, DBCommon.DBTypeEnum.String)
             End If
 
             ' The dot is turned into a comma before the TMoney conversion. So "12.50" and "12,50"
             ' are stored alike.
-            DBCommon.SetDbValue(mo_MailOutRow, "declared_amount", txtDeclaredAmount.Text.Replace(".", ","), DBCommon.DBTypeEnum.TMoney)
-            DBCommon.SetDbValue(mo_MailOutRow, "type_envelope", cmbTypeEnvelope.SelectedValue.ToString(), DBCommon.DBTypeEnum.TString)
+            DBCommon.SetDbValue(mo_MailOutRow, "declared_amount", txtDeclaredAmount.Text.Replace(".", ","), DBCommon.DBTypeEnum.Currency)
+            DBCommon.SetDbValue(mo_MailOutRow, "type_envelope", cmbTypeEnvelope.SelectedValue.ToString(), DBCommon.DBTypeEnum.String)
 
             'Сохраняем свойство АПИ
             If Not mo_MailOutRow.Isrpss_idNull AndAlso Not String.IsNullOrEmpty(mo_MailOutRow.rpss_id) Then
@@ -771,10 +771,10 @@ Partial Public Class MailOutPropsForm
                     mo_MailOutRow.Setrpss_api_sendedNull()
                 End If
 
-                DBCommon.SetDbValue(mo_MailOutRow, "rpss_status", CStr(CInt(apiTabContent.TabData.Status)), DBCommon.DBTypeEnum.TInteger)
+                DBCommon.SetDbValue(mo_MailOutRow, "rpss_status", CStr(CInt(apiTabContent.TabData.Status)), DBCommon.DBTypeEnum.Integer)
                 ' For API-linked letters the track number comes from the API tab. It replaces the
                 ' text box value written a few lines above.
-                DBCommon.SetDbValue(mo_MailOutRow, "post_track_number", apiTabContent.TabData.TrackNumber, DBCommon.DBTypeEnum.TString)
+                DBCommon.SetDbValue(mo_MailOutRow, "post_track_number", apiTabContent.TabData.TrackNumber, DBCommon.DBTypeEnum.String)
             End If
 
             ' This is remembered in settings and applied to the next new letter.
@@ -1094,7 +1094,7 @@ Partial Public Class MailOutPropsForm
 
                 If Not mailin Is Nothing Then
                     'связанная вход. корр. получает признак внесения в журнал
-                    DBCommon.SetDbValue(mailin, "include_report_other_data", Me.cbInReportOtherData.Checked.ToString, DBCommon.DBTypeEnum.TBoolean)
+                    DBCommon.SetDbValue(mailin, "include_report_other_data", Me.cbInReportOtherData.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
 
                     'Если у входящего нет формулировки, заполняем её
                     If String.IsNullOrEmpty(mailin.report_string) Then
@@ -1128,7 +1128,7 @@ Partial Public Class MailOutPropsForm
                             End If
                         End If
 
-                        If Not String.IsNullOrEmpty(text) Then DBCommon.SetDbValue(mailin, "report_string", text, DBCommon.DBTypeEnum.TString)
+                        If Not String.IsNullOrEmpty(text) Then DBCommon.SetDbValue(mailin, "report_string", text, DBCommon.DBTypeEnum.String)
                     End If
 
                     MailInBO.Update(mo_MailInDO, Nothing)
@@ -1181,8 +1181,8 @@ Partial Public Class MailOutPropsForm
                     ' Both flags are copied to every answering incoming letter, not only the one
                     ' that was cleared.
                     For Each rowData As MailDS.MailInRow In mailins
-                        DBCommon.SetDbValue(rowData, "include_report", Me.cbInReportMeasures.Checked.ToString, DBCommon.DBTypeEnum.TBoolean)
-                        DBCommon.SetDbValue(rowData, "include_report_other_data", Me.cbInReportOtherData.Checked.ToString, DBCommon.DBTypeEnum.TBoolean)
+                        DBCommon.SetDbValue(rowData, "include_report", Me.cbInReportMeasures.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
+                        DBCommon.SetDbValue(rowData, "include_report_other_data", Me.cbInReportOtherData.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
                     Next
 
                     MailInBO.Update(mo_MailInDO, Nothing)

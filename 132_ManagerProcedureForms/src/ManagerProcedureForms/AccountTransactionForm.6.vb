@@ -18,30 +18,30 @@ Namespace ManagerProcedureForms
             Dim transactionTable As AccountDS.AccountTransactionDataTable = _accountData.AccountTransaction
             Select Case _accountingType
                 Case AccountingTypeEnum.Income
-                    SetDbValue(mainRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.GuidType)
+                    SetDbValue(mainRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.Guid)
                     ' The amount is parsed as currency in the current culture. Text that is not a
                     ' number throws FormatException.
-                    SetDbValue(mainRow, "amount", Double.Parse(tbAmount.Text, System.Globalization.NumberStyles.Currency).ToString, DBTypeEnum.Money)
-                    SetDbValue(mainRow, "subcategory", tbSubcategory.Text, DBTypeEnum.OtherStringType)
-                    SetDbValue(mainRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.BooleanType)
-                    SetDbValue(mainRow, "income_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.BooleanType)
+                    SetDbValue(mainRow, "amount", Double.Parse(tbAmount.Text, System.Globalization.NumberStyles.Currency).ToString, DBTypeEnum.Currency)
+                    SetDbValue(mainRow, "subcategory", tbSubcategory.Text, DBTypeEnum.String)
+                    SetDbValue(mainRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.Boolean)
+                    SetDbValue(mainRow, "income_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.Boolean)
                     ' The stored flag is the inverse of the checkbox.
-                    SetDbValue(mainRow, "show_in_report", CStr(Not cbReportShown.Checked), DBTypeEnum.BooleanType)
+                    SetDbValue(mainRow, "show_in_report", CStr(Not cbReportShown.Checked), DBTypeEnum.Boolean)
                 Case AccountingTypeEnum.Outcome
-                    SetDbValue(mainRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.GuidType)
+                    SetDbValue(mainRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.Guid)
                     ' Outcome amounts are stored negative by prefixing "-". Code that reads the
                     ' claim sums later uses Math.Abs.
-                    SetDbValue(mainRow, "amount", "-" & Double.Parse(tbAmount.Text.Trim(), System.Globalization.NumberStyles.Currency).ToString(), DBTypeEnum.Money)
-                    SetDbValue(mainRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.OtherStringType)
-                    SetDbValue(mainRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.BooleanType)
+                    SetDbValue(mainRow, "amount", "-" & Double.Parse(tbAmount.Text.Trim(), System.Globalization.NumberStyles.Currency).ToString(), DBTypeEnum.Currency)
+                    SetDbValue(mainRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.String)
+                    SetDbValue(mainRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.Boolean)
                     ' A new claim id is made only when the queue combo is enabled, a queue is
                     ' chosen, the entry is not linked to the procedure and no claim is attached
                     ' yet. The id goes back to the caller through newClaimId.
                     If cmbCurClaimsQueue.Enabled AndAlso Not cmbCurClaimsQueue.SelectedItem.Equals("не добавлять") AndAlso Not IsLinkedToProcedure AndAlso _curClaimId.Equals(Guid.Empty) Then
                         newClaimId = Guid.NewGuid()
-                        SetDbValue(mainRow, "cur_claim_id", newClaimId.ToString(), DBTypeEnum.GuidType)
+                        SetDbValue(mainRow, "cur_claim_id", newClaimId.ToString(), DBTypeEnum.Guid)
                     End If
-                    SetDbValue(mainRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.BooleanType)
+                    SetDbValue(mainRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.Boolean)
                 Case AccountingTypeEnum.Move
                     ' A transfer needs a second row at index 1 of the table. The pair row is only
                     ' assigned here, so for Income and Outcome it keeps whatever the caller passed
@@ -51,44 +51,44 @@ Namespace ManagerProcedureForms
                     Dim _debtorAccountTarget As AccountEntry = CType(cmbDebtorAccountTarget.SelectedItem, AccountEntry)
                     'Исходный и кории - это расход
                     If mainRow.amount < 0 Then
-                        SetDbValue(mainRow, "account_id", Util.FormatGuid(CType(cmbAccountSource.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.GuidType)
-                        SetDbValue(mainRow, "amount", "-" & Double.Parse(tbAmount.Text.Trim(), System.Globalization.NumberStyles.Currency).ToString(), DBTypeEnum.Money)
-                        SetDbValue(pairRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.GuidType)
-                        SetDbValue(pairRow, "amount", tbAmount.Text, DBTypeEnum.Money)
-                        SetDbValue(mainRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.BooleanType)
-                        SetDbValue(pairRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.BooleanType)
-                        SetDbValue(mainRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.OtherStringType)
-                        SetDbValue(mainRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.BooleanType)
-                        SetDbValue(pairRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.BooleanType)
+                        SetDbValue(mainRow, "account_id", Util.FormatGuid(CType(cmbAccountSource.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.Guid)
+                        SetDbValue(mainRow, "amount", "-" & Double.Parse(tbAmount.Text.Trim(), System.Globalization.NumberStyles.Currency).ToString(), DBTypeEnum.Currency)
+                        SetDbValue(pairRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.Guid)
+                        SetDbValue(pairRow, "amount", tbAmount.Text, DBTypeEnum.Currency)
+                        SetDbValue(mainRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.Boolean)
+                        SetDbValue(pairRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.Boolean)
+                        SetDbValue(mainRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.String)
+                        SetDbValue(mainRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.Boolean)
+                        SetDbValue(pairRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.Boolean)
                         If _debtorAccountSource.DebtorAccount Is Nothing Then
                             mainRow.Setdeptor_account_idNull()
                         Else
-                            SetDbValue(mainRow, "deptor_account_id", Util.FormatGuid(_debtorAccountSource.DebtorAccount.deptor_account_id), DBTypeEnum.GuidType)
+                            SetDbValue(mainRow, "deptor_account_id", Util.FormatGuid(_debtorAccountSource.DebtorAccount.deptor_account_id), DBTypeEnum.Guid)
                         End If
                         If _debtorAccountTarget.DebtorAccount Is Nothing Then
                             pairRow.Setdeptor_account_idNull()
                         Else
-                            SetDbValue(pairRow, "deptor_account_id", Util.FormatGuid(_debtorAccountTarget.DebtorAccount.deptor_account_id), DBTypeEnum.GuidType)
+                            SetDbValue(pairRow, "deptor_account_id", Util.FormatGuid(_debtorAccountTarget.DebtorAccount.deptor_account_id), DBTypeEnum.Guid)
                         End If
                     Else
-                        SetDbValue(mainRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.GuidType)
-                        SetDbValue(mainRow, "amount", Double.Parse(tbAmount.Text, System.Globalization.NumberStyles.Currency).ToString, DBTypeEnum.Money)
-                        SetDbValue(pairRow, "account_id", Util.FormatGuid(CType(cmbAccountSource.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.GuidType)
-                        SetDbValue(pairRow, "amount", "-" & tbAmount.Text.Trim(), DBTypeEnum.Money)
-                        SetDbValue(mainRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.BooleanType)
-                        SetDbValue(pairRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.BooleanType)
-                        SetDbValue(mainRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.OtherStringType)
-                        SetDbValue(mainRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.BooleanType)
-                        SetDbValue(pairRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.BooleanType)
+                        SetDbValue(mainRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.Guid)
+                        SetDbValue(mainRow, "amount", Double.Parse(tbAmount.Text, System.Globalization.NumberStyles.Currency).ToString, DBTypeEnum.Currency)
+                        SetDbValue(pairRow, "account_id", Util.FormatGuid(CType(cmbAccountSource.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.Guid)
+                        SetDbValue(pairRow, "amount", "-" & tbAmount.Text.Trim(), DBTypeEnum.Currency)
+                        SetDbValue(mainRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.Boolean)
+                        SetDbValue(pairRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.Boolean)
+                        SetDbValue(mainRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.String)
+                        SetDbValue(mainRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.Boolean)
+                        SetDbValue(pairRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.Boolean)
                         If _debtorAccountSource.DebtorAccount Is Nothing Then
                             pairRow.Setdeptor_account_idNull()
                         Else
-                            SetDbValue(pairRow, "deptor_account_id", Util.FormatGuid(_debtorAccountSource.DebtorAccount.deptor_account_id), DBTypeEnum.GuidType)
+                            SetDbValue(pairRow, "deptor_account_id", Util.FormatGuid(_debtorAccountSource.DebtorAccount.deptor_account_id), DBTypeEnum.Guid)
                         End If
                         If _debtorAccountTarget.DebtorAccount Is Nothing Then
                             mainRow.Setdeptor_account_idNull()
                         Else
-                            SetDbValue(mainRow, "deptor_account_id", Util.FormatGuid(_debtorAccountTarget.DebtorAccount.deptor_account_id), DBTypeEnum.GuidType)
+                            SetDbValue(mainRow, "deptor_account_id", Util.FormatGuid(_debtorAccountTarget.DebtorAccount.deptor_account_id), DBTypeEnum.Guid)
                         End If
                     End If
                     If cbAutoBasing.Checked Then
@@ -97,19 +97,19 @@ Namespace ManagerProcedureForms
                         pairRow.payment_basing = tbPaymentBasing.Text
                     End If
             End Select
-            SetDbValue(mainRow, "docnum", tbDocNum.Text, DBTypeEnum.OtherStringType)
-            SetDbValue(mainRow, "doctype", tbDocType.Text, DBTypeEnum.OtherStringType)
+            SetDbValue(mainRow, "docnum", tbDocNum.Text, DBTypeEnum.String)
+            SetDbValue(mainRow, "doctype", tbDocType.Text, DBTypeEnum.String)
             ' An invalid transaction date is replaced by today's date. The text box is changed as
             ' well, not only the row.
             If Not ValidationContext.DateIsValid(mtbTransactionDate, False) Then
                 mtbTransactionDate.Text = Date.Now.ToShortDateString()
             End If
-            SetDbValue(mainRow, "transaction_date", mtbTransactionDate.Text, DBTypeEnum.DateTimeType)
-            SetDbValue(mainRow, "category", cmbCategory.Text, DBTypeEnum.OtherStringType)
-            SetDbValue(mainRow, "notes", tbNotes.Text, DBTypeEnum.OtherStringType)
-            SetDbValue(mainRow, "payment_date", mtbPaymentDate.Text, DBTypeEnum.DateTimeType)
-            SetDbValue(mainRow, "payer", tbPayer.Text, DBTypeEnum.OtherStringType)
-            SetDbValue(mainRow, "payer_inn", _payerInn, DBTypeEnum.OtherStringType)
+            SetDbValue(mainRow, "transaction_date", mtbTransactionDate.Text, DBTypeEnum.DateTime)
+            SetDbValue(mainRow, "category", cmbCategory.Text, DBTypeEnum.String)
+            SetDbValue(mainRow, "notes", tbNotes.Text, DBTypeEnum.String)
+            SetDbValue(mainRow, "payment_date", mtbPaymentDate.Text, DBTypeEnum.DateTime)
+            SetDbValue(mainRow, "payer", tbPayer.Text, DBTypeEnum.String)
+            SetDbValue(mainRow, "payer_inn", _payerInn, DBTypeEnum.String)
             If cbAutoBasing.Checked Then
                 mainRow.Setpayment_basingNull()
             Else
@@ -135,7 +135,7 @@ Namespace ManagerProcedureForms
                 If _debtorAccountTarget.DebtorAccount Is Nothing Then
                     mainRow.Setdeptor_account_idNull()
                 Else
-                    SetDbValue(mainRow, "deptor_account_id", Util.FormatGuid(_debtorAccountTarget.DebtorAccount.deptor_account_id), DBTypeEnum.GuidType)
+                    SetDbValue(mainRow, "deptor_account_id", Util.FormatGuid(_debtorAccountTarget.DebtorAccount.deptor_account_id), DBTypeEnum.Guid)
                 End If
             End If
         End Sub
@@ -360,10 +360,10 @@ Namespace ManagerProcedureForms
                             Dim _creditorClaimHistoryRow As CreditorRegistryDS.CreditorClaimHistoryRow = CreditorClaimHistoryBO.NewCreditorClaimHistoryRow(GetCreditorRegistryDS)
                             _creditorClaimHistoryRow.hist_id = Guid.NewGuid()
                             _creditorClaimHistoryRow.claim_id = row.cur_claim_id
-                            SetDbValue(_creditorClaimHistoryRow, "sum_paid", CStr(Math.Abs(row.amount)), DBTypeEnum.Money)
-                            SetDbValue(_creditorClaimHistoryRow, "date_paid", CStr(row.payment_date), DBTypeEnum.DateTimeType)
-                            SetDbValue(_creditorClaimHistoryRow, "date_in", CStr(row.payment_date), DBTypeEnum.DateTimeType)
-                            SetDbValue(_creditorClaimHistoryRow, "outcome_id", row.transaction_id.ToString(), DBTypeEnum.GuidType)
+                            SetDbValue(_creditorClaimHistoryRow, "sum_paid", CStr(Math.Abs(row.amount)), DBTypeEnum.Currency)
+                            SetDbValue(_creditorClaimHistoryRow, "date_paid", CStr(row.payment_date), DBTypeEnum.DateTime)
+                            SetDbValue(_creditorClaimHistoryRow, "date_in", CStr(row.payment_date), DBTypeEnum.DateTime)
+                            SetDbValue(_creditorClaimHistoryRow, "outcome_id", row.transaction_id.ToString(), DBTypeEnum.Guid)
                             ' The line number is taken for today's date, not the payment date.
                             _creditorClaimHistoryRow.number_line = CreditorClaimHistoryBO.GetNextNumberLineAndExclude(Date.Now.Date, row.cur_claim_id, _dbTransaction)
                             ' The new row is added to the table before Create is called with the

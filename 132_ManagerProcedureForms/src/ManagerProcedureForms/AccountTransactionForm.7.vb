@@ -216,7 +216,7 @@ Partial Public Class AccountTransactionForm
       DBCommon.SetDbValue(rowCreditorClaimHistory, "sum_paid", tbAmount.Text, DBCommon.DBTypeEnum.Currency)
       DBCommon.SetDbValue(rowCreditorClaimHistory, "date_paid", mtbPaymentDate.Text, DBCommon.DBTypeEnum.DateTime)
       DBCommon.SetDbValue(rowCreditorClaimHistory, "date_in", mtbPaymentDate.Text, DBCommon.DBTypeEnum.DateTime)
-      DBCommon.SetDbValue(rowCreditorClaimHistory, "outcome_id", newCreditorClaimRow.transaction_id.ToString(), DBCommon.DBTypeEnum.GUID)
+      DBCommon.SetDbValue(rowCreditorClaimHistory, "outcome_id", newCreditorClaimRow.transaction_id.ToString(), DBCommon.DBTypeEnum.Guid)
       rowCreditorClaimHistory.number_line = OBVEVO.Data.BO.CreditorClaimHistoryBO.GetNextNumberLineAndExclude(Date.Now.Date, newCreditorClaimRow.claim_id, _dbTransaction)
       Me.GetCreditorRegistryDS.CreditorClaimHistory.AddCreditorClaimHistoryRow(rowCreditorClaimHistory)
       CreditorClaimHistoryBO.Create(Me.GetCreditorRegistryDS, Me._dbTransaction)

@@ -285,21 +285,21 @@ Partial Public Class ActionEditForm
         Dim nmRow As MailOutDS.MailOutRow = MailOutBO.NewMailOutRow(nmDS)
         Dim nmTable As MailOutDS.MailOutDataTable = nmDS.MailOut
 
-        SetDbValue(nmRow, "manproc_id", FormatGuid(_procedureId), DBTypeEnum.GUID)
-        SetDbValue(nmRow, "is_list", "False", DBTypeEnum.bool)
+        SetDbValue(nmRow, "manproc_id", FormatGuid(_procedureId), DBTypeEnum.Guid)
+        SetDbValue(nmRow, "is_list", "False", DBTypeEnum.Boolean)
         ' For this template the stored name is fixed wording and documentName is ignored. The
         ' regex below still sees that wording.
         If templateId.Equals(New Guid("0000294B-0000-0000-0000-000000000000")) Then
-            SetDbValue(nmRow, "document_name", "Ходатайство об истребовании у должника документов и сведений об имеющемся имуществе", DBTypeEnum.str)
+            SetDbValue(nmRow, "document_name", "Ходатайство об истребовании у должника документов и сведений об имеющемся имуществе", DBTypeEnum.String)
         Else
-            SetDbValue(nmRow, "document_name", documentName, DBTypeEnum.str)
+            SetDbValue(nmRow, "document_name", documentName, DBTypeEnum.String)
         End If
-        SetDbValue(nmRow, "send_date", GetDate((sendDate).Date), DBTypeEnum.date)
-        SetDbValue(nmRow, "mail_number", _next_mail_number, DBTypeEnum.str)
-        SetDbValue(nmRow, "receipt_date", String.Empty, DBTypeEnum.str)
-        SetDbValue(nmRow, "original_document_id", FormatGuid(originalDocumentId), DBTypeEnum.GUID)
-        SetDbValue(nmRow, "sender", sender, DBTypeEnum.str)
-        SetDbValue(nmRow, "sender_address", senderAddress, DBTypeEnum.str)
+        SetDbValue(nmRow, "send_date", GetDate((sendDate).Date), DBTypeEnum.Date)
+        SetDbValue(nmRow, "mail_number", _next_mail_number, DBTypeEnum.String)
+        SetDbValue(nmRow, "receipt_date", String.Empty, DBTypeEnum.String)
+        SetDbValue(nmRow, "original_document_id", FormatGuid(originalDocumentId), DBTypeEnum.Guid)
+        SetDbValue(nmRow, "sender", sender, DBTypeEnum.String)
+        SetDbValue(nmRow, "sender_address", senderAddress, DBTypeEnum.String)
 
         Dim m_Tpl As Guid = templateId
 
@@ -321,28 +321,28 @@ Partial Public Class ActionEditForm
         ' include_report is True only when one of the three templates above produced wording.
         ' Otherwise report_string is left unset.
         If _reportString.Length > 0 Then
-            DBCommon.SetDbValue(nmRow, "include_report", True, DBTypeEnum.bool)
-            DBCommon.SetDbValue(nmRow, "report_string", _reportString.ToString(), DBTypeEnum.str)
+            DBCommon.SetDbValue(nmRow, "include_report", True, DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(nmRow, "report_string", _reportString.ToString(), DBTypeEnum.String)
         Else
-            DBCommon.SetDbValue(nmRow, "include_report", False, DBTypeEnum.bool)
+            DBCommon.SetDbValue(nmRow, "include_report", False, DBTypeEnum.Boolean)
         End If
 
         Select Case m_Tpl
             Case DBCommon.GetGuid(DBCommon.TplDocumentID.submission0001_tpl_id), DBCommon.GetGuid(DBCommon.TplDocumentID.submission0001_1_tpl_id)
-                DBCommon.SetDbValue(nmRow, "type_request", CStr(DBCommon.RequestTypeEnum.provedenie_complementiy), DBTypeEnum.smallint)
+                DBCommon.SetDbValue(nmRow, "type_request", CStr(DBCommon.RequestTypeEnum.provedenie_complementiy), DBTypeEnum.SmallInt)
             Case DBCommon.GetGuid(DBCommon.TplDocumentID.submission0002_tpl_id)
-                DBCommon.SetDbValue(nmRow, "type_request", CStr(DBCommon.RequestTypeEnum.docs_and_info_from_debtor), DBTypeEnum.smallint)
+                DBCommon.SetDbValue(nmRow, "type_request", CStr(DBCommon.RequestTypeEnum.docs_and_info_from_debtor), DBTypeEnum.SmallInt)
             Case DBCommon.GetGuid(DBCommon.TplDocumentID.submission0003_tpl_id)
-                DBCommon.SetDbValue(nmRow, "type_request", CStr(DBCommon.RequestTypeEnum.movables_from_debtor), DBTypeEnum.smallint)
+                DBCommon.SetDbValue(nmRow, "type_request", CStr(DBCommon.RequestTypeEnum.movables_from_debtor), DBTypeEnum.SmallInt)
             Case Else
-                DBCommon.SetDbValue(nmRow, "type_request", CStr(DBCommon.RequestTypeEnum.none), DBTypeEnum.smallint)
+                DBCommon.SetDbValue(nmRow, "type_request", CStr(DBCommon.RequestTypeEnum.none), DBTypeEnum.SmallInt)
         End Select
 
         ' Runs after the template mapping above, so any document name starting with "ходатайство"
         ' (case-insensitive) overrides type_request with submission, whatever the template.
         Dim _type_request = New System.Text.RegularExpressions.Regex("^ходатайство", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         If _type_request.IsMatch(nmRow.document_name) Then
-            DBCommon.SetDbValue(nmRow, "type_request", CType(DBCommon.RequestTypeEnum.submission, Int32).ToString(), DBTypeEnum.smallint)
+            DBCommon.SetDbValue(nmRow, "type_request", CType(DBCommon.RequestTypeEnum.submission, Int32).ToString(), DBTypeEnum.SmallInt)
         End If
 
         ' Runs last on purpose: for its four template ids it overwrites document_name,
@@ -416,12 +416,12 @@ Partial Public Class ActionEditForm
         Dim nmTable As MailOrderDS.MailOrderDataTable = nmDS.MailOrder
 
 
-        SetDbValue(nmRow, "manproc_id", FormatGuid(_procedureId), DBTypeEnum.GUID)
-        SetDbValue(nmRow, "document_name", documentName, DBTypeEnum.str)
-        SetDbValue(nmRow, "send_date", GetDate((sendDate).Date), DBTypeEnum.date)
-        SetDbValue(nmRow, "mail_number", _next_mail_number.ToString(), DBTypeEnum.str)
-        SetDbValue(nmRow, "original_document_id", FormatGuid(originalDocumentId), DBTypeEnum.GUID)
-        SetDbValue(nmRow, "document_type", CType(DocumentType.order, Int32).ToString(), DBTypeEnum.int)
+        SetDbValue(nmRow, "manproc_id", FormatGuid(_procedureId), DBTypeEnum.Guid)
+        SetDbValue(nmRow, "document_name", documentName, DBTypeEnum.String)
+        SetDbValue(nmRow, "send_date", GetDate((sendDate).Date), DBTypeEnum.Date)
+        SetDbValue(nmRow, "mail_number", _next_mail_number.ToString(), DBTypeEnum.String)
+        SetDbValue(nmRow, "original_document_id", FormatGuid(originalDocumentId), DBTypeEnum.Guid)
+        SetDbValue(nmRow, "document_type", CType(DocumentType.order, Int32).ToString(), DBTypeEnum.Integer)
 
 
         nmTable.AddMailOrderRow(nmRow)
@@ -520,12 +520,12 @@ Partial Public Class ActionEditForm
         Dim nmTable As MailOtherDS.MailOtherDataTable = nmDS.MailOther
 
 
-        SetDbValue(nmRow, "manproc_id", FormatGuid(_procedureId), DBTypeEnum.GUID)
-        SetDbValue(nmRow, "document_name", documentName, DBTypeEnum.str)
-        SetDbValue(nmRow, "send_date", GetDate((sendDate).Date), DBTypeEnum.date)
-        SetDbValue(nmRow, "mail_number", _next_mail_number.ToString(), DBTypeEnum.str)
-        SetDbValue(nmRow, "original_document_id", FormatGuid(originalDocumentId), DBTypeEnum.GUID)
-        SetDbValue(nmRow, "document_type", CType(DocumentType.other, Int32).ToString(), DBTypeEnum.int)
+        SetDbValue(nmRow, "manproc_id", FormatGuid(_procedureId), DBTypeEnum.Guid)
+        SetDbValue(nmRow, "document_name", documentName, DBTypeEnum.String)
+        SetDbValue(nmRow, "send_date", GetDate((sendDate).Date), DBTypeEnum.Date)
+        SetDbValue(nmRow, "mail_number", _next_mail_number.ToString(), DBTypeEnum.String)
+        SetDbValue(nmRow, "original_document_id", FormatGuid(originalDocumentId), DBTypeEnum.Guid)
+        SetDbValue(nmRow, "document_type", CType(DocumentType.other, Int32).ToString(), DBTypeEnum.Integer)
 
 
         nmTable.AddMailOtherRow(nmRow)

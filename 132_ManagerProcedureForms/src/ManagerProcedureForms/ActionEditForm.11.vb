@@ -131,13 +131,13 @@ Namespace ManagerProcedureForms
       Select Case sonDoc
         Case DBCommon.GetGuid(DBCommon.TplDocumentID.TemplateStayClaimFromRegistrant),
               DBCommon.GetGuid(DBCommon.TplDocumentID.TemplateStayClaimFromLegal)
-          DBCommon.SetDbValue(MailRow, "type_request", CStr(1), DBCommon.DBTypeEnum.Default)
+          DBCommon.SetDbValue(MailRow, "type_request", CStr(1), DBCommon.DBTypeEnum.String)
 
         Case DBCommon.GetGuid(DBCommon.TplDocumentID.TemplateRequestBankruptFromRegistrant)
-          DBCommon.SetDbValue(MailRow, "type_request", CStr(2), DBCommon.DBTypeEnum.Default)
+          DBCommon.SetDbValue(MailRow, "type_request", CStr(2), DBCommon.DBTypeEnum.String)
 
         Case DBCommon.GetGuid(DBCommon.TplDocumentID.TemplateRequestCommentsFromRegistrant)
-          DBCommon.SetDbValue(MailRow, "type_request", CStr(3), DBCommon.DBTypeEnum.Default)
+          DBCommon.SetDbValue(MailRow, "type_request", CStr(3), DBCommon.DBTypeEnum.String)
       End Select
 
       Dim matchingPatern As String = "^ходатайство"

@@ -155,7 +155,7 @@ Namespace ManagerProcedureForms
                                 mailRow,
                                 "original_document_id",
                                 OBVEVO.Common.Util.FormatGuid(sId),
-                                OBVEVO.Data.DBCommon.DBTypeEnum.GuidOrNullEnum
+                                OBVEVO.Data.DBCommon.DBTypeEnum.Guid
                                 )
                             Call OBVEVO.Data.BO.MailOrderBO.Update(mailDs)
 
@@ -168,7 +168,7 @@ Namespace ManagerProcedureForms
                                 mailRow,
                                 "original_document_id",
                                 OBVEVO.Common.Util.FormatGuid(sId),
-                                OBVEVO.Data.DBCommon.DBTypeEnum.GuidOrNullEnum
+                                OBVEVO.Data.DBCommon.DBTypeEnum.Guid
                                 )
 
                             Call OBVEVO.Data.BO.MailOutBO.Update(mailDs, Nothing, Nothing)
@@ -181,7 +181,7 @@ Namespace ManagerProcedureForms
                                 mailRow,
                                 "original_document_id",
                                 OBVEVO.Common.Util.FormatGuid(sId),
-                                OBVEVO.Data.DBCommon.DBTypeEnum.GuidOrNullEnum
+                                OBVEVO.Data.DBCommon.DBTypeEnum.Guid
                                 )
 
                             Call OBVEVO.Data.BO.MailOtherBO.Update(mailDs)
@@ -416,7 +416,7 @@ Namespace ManagerProcedureForms
                                             mailRow,
                                             "original_document_id",
                                             OBVEVO.Common.Util.FormatGuid(Id),
-                                            OBVEVO.Data.DBCommon.DBTypeEnum.GuidOrNullEnum
+                                            OBVEVO.Data.DBCommon.DBTypeEnum.Guid
                                             )
                                         Call OBVEVO.Data.BO.MailOrderBO.Update(mailDs)
 
@@ -428,7 +428,7 @@ Namespace ManagerProcedureForms
                                             mailRow,
                                             "original_document_id",
                                             OBVEVO.Common.Util.FormatGuid(Id),
-                                            OBVEVO.Data.DBCommon.DBTypeEnum.GuidOrNullEnum
+                                            OBVEVO.Data.DBCommon.DBTypeEnum.Guid
                                             )
 
                                         Call OBVEVO.Data.BO.MailOutBO.Update(mailDs, Nothing, Nothing)
@@ -441,7 +441,7 @@ Namespace ManagerProcedureForms
                                             mailRow,
                                             "original_document_id",
                                             OBVEVO.Common.Util.FormatGuid(Id),
-                                            OBVEVO.Data.DBCommon.DBTypeEnum.GuidOrNullEnum
+                                            OBVEVO.Data.DBCommon.DBTypeEnum.Guid
                                             )
 
                                         Call OBVEVO.Data.BO.MailOtherBO.Update(mailDs)
@@ -631,7 +631,7 @@ Namespace ManagerProcedureForms
                             drActionStatus,
                             "done_date",
                             txtDate_Done.Text,
-                            OBVEVO.Data.DBCommon.DBTypeEnum.DateTimeEnum)
+                            OBVEVO.Data.DBCommon.DBTypeEnum.DateTime)
                     Else
                         drActionStatus.Setdone_dateNull()
                     End If
@@ -653,7 +653,7 @@ Namespace ManagerProcedureForms
                             drActionStatus,
                             "planned_date",
                             txtDeadline.Text,
-                            OBVEVO.Data.DBCommon.DBTypeEnum.DateTimeEnum)
+                            OBVEVO.Data.DBCommon.DBTypeEnum.DateTime)
                     Else
                         drActionStatus.Setplanned_dateNull()
                     End If

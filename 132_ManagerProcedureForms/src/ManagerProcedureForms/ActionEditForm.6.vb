@@ -324,7 +324,7 @@ Partial Public Class ActionEditForm
         actionRow.manproc_id = _procedureId
         _viewActionRow = _viewActionData.ViewMngProcAction(0)
 
-        txtName.Text = DBCommon.StringDBValue(actionRow, "name", DBCommon.DBTypeEnum.dbtString)
+        txtName.Text = DBCommon.StringDBValue(actionRow, "name", DBCommon.DBTypeEnum.String)
         chkDone.Checked = DBCommon.BoolDBValue(_viewActionRow, "a_done")
 
         canEdit = True
@@ -348,11 +348,11 @@ Partial Public Class ActionEditForm
         lblHided.Visible = Not isSpecial
         chkHided.Visible = Not isSpecial
 
-        txtDescription.Text = DBCommon.StringDBValue(actionRow, "description", DBCommon.DBTypeEnum.dbtString)
+        txtDescription.Text = DBCommon.StringDBValue(actionRow, "description", DBCommon.DBTypeEnum.String)
         _isDone = chkDone.Checked
         _isEditing = chkHided.Checked
-        txtRecomendation.Text = DBCommon.StringDBValue(actionRow, "recommendations", DBCommon.DBTypeEnum.dbtString)
-        txtDate_Done.Text = DBCommon.StringDBValue(_viewActionRow, "a_done_date", DBCommon.DBTypeEnum.dbtDate)
+        txtRecomendation.Text = DBCommon.StringDBValue(actionRow, "recommendations", DBCommon.DBTypeEnum.String)
+        txtDate_Done.Text = DBCommon.StringDBValue(_viewActionRow, "a_done_date", DBCommon.DBTypeEnum.Date)
         txtDate_Done.Enabled = canEdit
         dpDate_Done.Enabled = canEdit
         Me.Text = "Мероприятие — " & txtName.Text

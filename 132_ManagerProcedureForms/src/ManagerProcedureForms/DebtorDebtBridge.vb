@@ -177,7 +177,7 @@ Namespace ManagerProcedureForms
                     ' The result is a JSON string, or "" on cancel.
                     Dim invoice As Object = New Global.DebtorWorkerImport.SelectedInvoiceRow(Of Boolean, Object, Object, String, Guid)(True,
                         IIf(IsDBNull(row("payment_date")), String.Empty, DBCommon.StringDBValue(row, "payment_date", DBCommon.DBTypeEnum.DateTime)),
-                        IIf(IsDBNull(row("payer")), String.Empty, DBCommon.StringDBValue(row, "payer", DBCommon.DBTypeEnum.Text)),
+                        IIf(IsDBNull(row("payer")), String.Empty, DBCommon.StringDBValue(row, "payer", DBCommon.DBTypeEnum.String)),
                         row.amount.ToString().Replace(",", "."),
                         row.transaction_id)
                     Return New System.Web.Script.Serialization.JavaScriptSerializer().Serialize(invoice)

@@ -61,7 +61,7 @@ Namespace ManagerProcedureForms
                     Case DBTypeEnum.Integer
                         fmt = "d"
                         align = HorizontalAlignment.Right
-                    Case DBTypeEnum.Float
+                    Case DBTypeEnum.Double
                         fmt = "g"
                         align = HorizontalAlignment.Right
                 End Select

@@ -252,15 +252,15 @@ Public Class LivingWageRepaymentBridge
 				End If
 				' Дата создания документа
 				DBCommon.SetDbValue(row, "transaction_date", livingWageInfo.DocDate,
-								  DBCommon.DBTypeEnum.Datetime)
+								  DBCommon.DBTypeEnum.DateTime)
 				' Дата перечисление средств
 				DBCommon.SetDbValue(row, "payment_date", livingWageInfo.PaymentDate,
-								  DBCommon.DBTypeEnum.Datetime)
+								  DBCommon.DBTypeEnum.DateTime)
 
 				' The expense is stored as a negative amount, for example PaymentSum 1500 becomes
 				' "-1500".
 				DBCommon.SetDbValue(row, "amount", $"-{livingWageInfo.PaymentSum}",
-								  DBCommon.DBTypeEnum.Money)
+								  DBCommon.DBTypeEnum.Currency)
 				accountDs.AccountTransaction.AddAccountTransactionRow(row)
 
 				BO.AccountTransactionBO.Update(accountDs)

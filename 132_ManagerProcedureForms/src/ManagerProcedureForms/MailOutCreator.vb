@@ -159,7 +159,7 @@ Public Class MailOutCreator
         Dim mailOutData = New MailOutDS
         Dim mailoutrow As MailOutDS.MailOutRow = MailOutBO.NewMailOutRow(mailOutData)
         DBCommon.SetDbValue(mailoutrow, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(mailoutrow, "is_list", "False", DBCommon.DBTypeEnum.Logical)
+        DBCommon.SetDbValue(mailoutrow, "is_list", "False", DBCommon.DBTypeEnum.Boolean)
         ' Only the date part is stored; the time of day is dropped.
         DBCommon.SetDbValue(mailoutrow, "send_date", Util.GetDate(sendDate.Date), DBCommon.DBTypeEnum.DateTime)
 
@@ -168,14 +168,14 @@ Public Class MailOutCreator
         Else : DBCommon.SetDbValue(mailoutrow, "response_waiting_date", Nothing, DBCommon.DBTypeEnum.DateTime)
         End If
 
-        DBCommon.SetDbValue(mailoutrow, "mail_number", mailNumber, DBCommon.DBTypeEnum.MEMO)
-        DBCommon.SetDbValue(mailoutrow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.MEMO)
-        DBCommon.SetDbValue(mailoutrow, "sender", recipientName, DBCommon.DBTypeEnum.MEMO)
-        DBCommon.SetDbValue(mailoutrow, "sender_address", recipientAddress, DBCommon.DBTypeEnum.MEMO)
+        DBCommon.SetDbValue(mailoutrow, "mail_number", mailNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(mailoutrow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(mailoutrow, "sender", recipientName, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(mailoutrow, "sender_address", recipientAddress, DBCommon.DBTypeEnum.String)
 
         Dim strMailRegistryTypeEnvelope = Settings.Instance.AMailRegistryTypeEnvelope
         If (Not String.IsNullOrEmpty(strMailRegistryTypeEnvelope)) Then
-            DBCommon.SetDbValue(mailoutrow, "type_envelope", strMailRegistryTypeEnvelope, DBCommon.DBTypeEnum.MEMO)
+            DBCommon.SetDbValue(mailoutrow, "type_envelope", strMailRegistryTypeEnvelope, DBCommon.DBTypeEnum.String)
         End If
 
         Dim typerequest = 0
@@ -189,26 +189,26 @@ Public Class MailOutCreator
         ' "Ходатайство" or one in the excluded ids. Everything else is included.
         If isPacket Then
             If Not Me.IsExcludedFromReport(typerequest, recipientTitle, recipientKind) Then
-                DBCommon.SetDbValue(mailoutrow, "include_report", "True", DBCommon.DBTypeEnum.Logical)
+                DBCommon.SetDbValue(mailoutrow, "include_report", "True", DBCommon.DBTypeEnum.Boolean)
                 Dim phraseBuilder As New ReportPhraseBuilder(procedureId, procedureId)
                 ' The packet phrase uses the caller's reportOption and always passes False for the
                 ' physical-person flag.
                 Dim _reportstring = phraseBuilder.BuildPhrase(CType(typerequest, DBCommon.RequestTypeEnum), recipientName, documentName, reportOption, debtorSex, False)
-                DBCommon.SetDbValue(mailoutrow, "report_string", _reportstring, DBCommon.DBTypeEnum.MEMO)
+                DBCommon.SetDbValue(mailoutrow, "report_string", _reportstring, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(mailoutrow, "include_report", "False", DBCommon.DBTypeEnum.Logical)
+                DBCommon.SetDbValue(mailoutrow, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
             End If
         ElseIf hasMailNumber Then
-            DBCommon.SetDbValue(mailoutrow, "include_report", "False", DBCommon.DBTypeEnum.Logical)
+            DBCommon.SetDbValue(mailoutrow, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
         ElseIf documentName.Contains("Ходатайство") OrElse excludedDocumentIds.Contains(Util.ConvertGuidToLong(CType(documentId, Guid))) Then
-            DBCommon.SetDbValue(mailoutrow, "include_report", "False", DBCommon.DBTypeEnum.Logical)
+            DBCommon.SetDbValue(mailoutrow, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
         Else
             Dim phraseBuilder As New ReportPhraseBuilder(procedureId, procedureId)
-            DBCommon.SetDbValue(mailoutrow, "include_report", "True", DBCommon.DBTypeEnum.Logical)
+            DBCommon.SetDbValue(mailoutrow, "include_report", "True", DBCommon.DBTypeEnum.Boolean)
             Dim report_string = phraseBuilder.BuildPhrase(CType(typerequest, DBCommon.RequestTypeEnum), recipientName, documentName, ReportPhraseBuilder.MailOutOption.None, debtorSex, isPhysicalPerson)
-            DBCommon.SetDbValue(mailoutrow, "report_string", report_string, DBCommon.DBTypeEnum.MEMO)
+            DBCommon.SetDbValue(mailoutrow, "report_string", report_string, DBCommon.DBTypeEnum.String)
         End If
-        DBCommon.SetDbValue(mailoutrow, "document_name", documentName, DBCommon.DBTypeEnum.MEMO)
+        DBCommon.SetDbValue(mailoutrow, "document_name", documentName, DBCommon.DBTypeEnum.String)
         ' Stored in every branch, even when the report is not included.
         DBCommon.SetDbValue(mailoutrow, "measure_report_type", reportOption, DBCommon.DBTypeEnum.Number)
 
@@ -264,22 +264,22 @@ Public Class MailOutCreator
         End If
         Dim mailoutrow As MailOutDS.MailOutRow = MailOutBO.NewMailOutRow(mailOutData)
         DBCommon.SetDbValue(mailoutrow, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(mailoutrow, "is_list", "False", DBCommon.DBTypeEnum.Logical)
+        DBCommon.SetDbValue(mailoutrow, "is_list", "False", DBCommon.DBTypeEnum.Boolean)
         If mailOut.SendDate > Nothing Then DBCommon.SetDbValue(mailoutrow, "send_date", Util.GetDate(mailOut.SendDate), DBCommon.DBTypeEnum.DateTime)
-        DBCommon.SetDbValue(mailoutrow, "mail_number", mailOut.MailNumber, DBCommon.DBTypeEnum.MEMO)
-        DBCommon.SetDbValue(mailoutrow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.MEMO)
-        DBCommon.SetDbValue(mailoutrow, "sender", mailOut.RecipientName, DBCommon.DBTypeEnum.MEMO)
-        DBCommon.SetDbValue(mailoutrow, "sender_address", mailOut.RecipientAddress, DBCommon.DBTypeEnum.MEMO)
+        DBCommon.SetDbValue(mailoutrow, "mail_number", mailOut.MailNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(mailoutrow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(mailoutrow, "sender", mailOut.RecipientName, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(mailoutrow, "sender_address", mailOut.RecipientAddress, DBCommon.DBTypeEnum.String)
 
         Dim strMailRegistryTypeEnvelope = Settings.Instance.AMailRegistryTypeEnvelope
         If (Not String.IsNullOrEmpty(strMailRegistryTypeEnvelope)) Then
-            DBCommon.SetDbValue(mailoutrow, "type_envelope", strMailRegistryTypeEnvelope, DBCommon.DBTypeEnum.MEMO)
+            DBCommon.SetDbValue(mailoutrow, "type_envelope", strMailRegistryTypeEnvelope, DBCommon.DBTypeEnum.String)
         End If
 
         DBCommon.SetDbValue(mailoutrow, "type_request", CType(mailOut.RequestType, String), DBCommon.DBTypeEnum.Number)
-        DBCommon.SetDbValue(mailoutrow, "include_report", mailOut.IncludeReport.ToString, DBCommon.DBTypeEnum.Logical)
-        DBCommon.SetDbValue(mailoutrow, "report_string", mailOut.ReportString, DBCommon.DBTypeEnum.MEMO)
-        DBCommon.SetDbValue(mailoutrow, "document_name", mailOut.DocumentName, DBCommon.DBTypeEnum.MEMO)
+        DBCommon.SetDbValue(mailoutrow, "include_report", mailOut.IncludeReport.ToString, DBCommon.DBTypeEnum.Boolean)
+        DBCommon.SetDbValue(mailoutrow, "report_string", mailOut.ReportString, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(mailoutrow, "document_name", mailOut.DocumentName, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(mailoutrow, "measure_report_type", CType(mailOut.MeasureReportType, String), DBCommon.DBTypeEnum.Number)
         If mailOut.ResponseWaitingDate <> Nothing Then
             DBCommon.SetDbValue(mailoutrow, "response_waiting_date", Util.GetDate(CType(mailOut.ResponseWaitingDate, Date)), DBCommon.DBTypeEnum.DateTime)
@@ -294,7 +294,7 @@ Public Class MailOutCreator
             ' types, as long as the reader uses the same setting.
             jsonSerializerSettings.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.All
             Dim personList_json As String = Newtonsoft.Json.JsonConvert.SerializeObject(mailOut.PacketRequestPersons, jsonSerializerSettings)
-            DBCommon.SetDbValue(mailoutrow, "personList_json", personList_json, DBCommon.DBTypeEnum.MEMO)
+            DBCommon.SetDbValue(mailoutrow, "personList_json", personList_json, DBCommon.DBTypeEnum.String)
         End If
 
         If mailOut.AttachedFiles IsNot Nothing Then
@@ -315,12 +315,12 @@ Public Class MailOutCreator
                 End If
             Next
             ' Set only when at least one file was actually moved.
-            If hasPinnedFile Then DBCommon.SetDbValue(mailoutrow, "has_pinned_file", CType(True, String), DBCommon.DBTypeEnum.Logical)
+            If hasPinnedFile Then DBCommon.SetDbValue(mailoutrow, "has_pinned_file", CType(True, String), DBCommon.DBTypeEnum.Boolean)
         End If
 
         ' The rpss fields are written only when an id is present.
         If Not String.IsNullOrEmpty(mailOut.RpssId) Then
-            DBCommon.SetDbValue(mailoutrow, "rpss_id", mailOut.RpssId, DBCommon.DBTypeEnum.MEMO)
+            DBCommon.SetDbValue(mailoutrow, "rpss_id", mailOut.RpssId, DBCommon.DBTypeEnum.String)
             DBCommon.SetDbValue(mailoutrow, "rpss_status", CType(mailOut.RpssStatus, String), DBCommon.DBTypeEnum.Number)
             mailoutrow.rpss_created = mailOut.RpssCreateDate
         End If

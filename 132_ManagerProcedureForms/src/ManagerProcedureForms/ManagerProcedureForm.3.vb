@@ -488,11 +488,11 @@ Partial Public Class ManagerProcedureForm
         End If
         _procedureRow = _procedureDataSet.ManagerProcedure.Item(0)
 
-        Text = "Свойства процедуры — " & DBCommon.StringDBValue(_procedureRow, "d_name", DBCommon.DBTypeEnum.sRequired) & ", " & DBCommon.StringDBValue(_procedureRow, "p_shortname", DBCommon.DBTypeEnum.sRequired)
+        Text = "Свойства процедуры — " & DBCommon.StringDBValue(_procedureRow, "d_name", DBCommon.DBTypeEnum.String) & ", " & DBCommon.StringDBValue(_procedureRow, "p_shortname", DBCommon.DBTypeEnum.String)
         btnClose.Text = IIf(_procedureRow.closed, "Вернуть из архива", "Архивировать процедуру")
 
-        txtDescription.Text = DBCommon.StringDBValue(_procedureRow, "description", DBCommon.DBTypeEnum.sRequired)
-        txtNote.Text = DBCommon.StringDBValue(_procedureRow, "notes", DBCommon.DBTypeEnum.sRequired)
+        txtDescription.Text = DBCommon.StringDBValue(_procedureRow, "description", DBCommon.DBTypeEnum.String)
+        txtNote.Text = DBCommon.StringDBValue(_procedureRow, "notes", DBCommon.DBTypeEnum.String)
 
         listRepr.FillListRepresentative(_manProcId)
         LoadAppeals(_procedureRow.appeals)

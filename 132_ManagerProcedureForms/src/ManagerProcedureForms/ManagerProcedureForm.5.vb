@@ -38,7 +38,7 @@ Partial Public Class ManagerProcedureForm
         DBCommon.SetDbValue(assport, "assigned_manager_date", _generalTab2.ManagerAssingFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
         DBCommon.SetDbValue(assport, "assigned_manager_resolute", _generalTab2.ManagerAssingFoundation.ResoluteDate, DBCommon.DBTypeEnum.DateTime)
 
-        DBCommon.SetDbValue(assport, "beginFoundation", _generalTab2.BeginFoundation.FoundationType, DBCommon.DBTypeEnum.Int)
+        DBCommon.SetDbValue(assport, "beginFoundation", _generalTab2.BeginFoundation.FoundationType, DBCommon.DBTypeEnum.Integer)
         ' A foundation type of 2 is the only case that keeps an appeal court. Any other type
         ' clears the court column.
         If assport.beginFoundation = 2 Then
@@ -47,7 +47,7 @@ Partial Public Class ManagerProcedureForm
             assport.Setbegin_foundation_courtNull()
         End If
 
-        DBCommon.SetDbValue(assport, "appointFoundation", _generalTab2.ManagerAssingFoundation.FoundationType, DBCommon.DBTypeEnum.Int)
+        DBCommon.SetDbValue(assport, "appointFoundation", _generalTab2.ManagerAssingFoundation.FoundationType, DBCommon.DBTypeEnum.Integer)
         If assport.appointFoundation = 2 Then
             assport.appoint_foundation_court = _generalTab2.ManagerAssingFoundation.AppealCourt
         Else
@@ -61,7 +61,7 @@ Partial Public Class ManagerProcedureForm
         ' Deceased-foundation fields are kept only for the absent-debtor procedure type. Every
         ' other type stores -1 and nulls, so stale values cannot survive a type change.
         If assport.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptAbsentDebtor) Then
-            DBCommon.SetDbValue(assport, "deceased_foundation", _generalTab2.DeceasedFoundation.FoundationType, DBCommon.DBTypeEnum.Int)
+            DBCommon.SetDbValue(assport, "deceased_foundation", _generalTab2.DeceasedFoundation.FoundationType, DBCommon.DBTypeEnum.Integer)
             DBCommon.SetDbValue(assport, "deceased_resolution_date", _generalTab2.DeceasedFoundation.ResoluteDate, DBCommon.DBTypeEnum.DateTime)
             DBCommon.SetDbValue(assport, "deceased_foundation_date", _generalTab2.DeceasedFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
             If assport.deceased_foundation = 2 Then
@@ -70,7 +70,7 @@ Partial Public Class ManagerProcedureForm
                 assport.Setdeceased_foundation_courtNull()
             End If
         Else
-            DBCommon.SetDbValue(assport, "deceased_foundation", -1, DBCommon.DBTypeEnum.Int)
+            DBCommon.SetDbValue(assport, "deceased_foundation", -1, DBCommon.DBTypeEnum.Integer)
             assport.Setdeceased_foundation_dateNull()
             assport.Setdeceased_resolution_dateNull()
             assport.Setdeceased_foundation_courtNull()

@@ -481,7 +481,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
                             _generalTab2.DeclarationDate = dateForm.txtDate.Text
 
                             DBCommon.SetDbValue(_procedureDataSet.ManagerProcedure(0), "declaration_date",
-                                dateForm.txtDate.Text, DBCommon.DBTypeEnum.DBStrValue)
+                                dateForm.txtDate.Text, DBCommon.DBTypeEnum.String)
                             BO.ManagerProcedureBO.Update(_procedureDataSet)
 
                             BrowserExtension.InvokeVoidScript(wbMainInfo, "window.setContentForTab",
@@ -630,7 +630,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
                     _formMode <> 3 Then
                     DBCommon.SetDbValue(_procedureDataSet.ManagerProcedure(0), "appeals",
                                         New JavaScriptSerializer().Serialize(_appealItems),
-                                    DBCommon.DBTypeEnum.DBMemoValue)
+                                    DBCommon.DBTypeEnum.String)
                     BO.ManagerProcedureBO.Update(_procedureDataSet)
                 End If
             Catch ex As Exception

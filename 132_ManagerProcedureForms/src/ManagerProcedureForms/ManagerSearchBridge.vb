@@ -441,10 +441,10 @@ Namespace ManagerProcedureForms
 				' The fields are filled only when no manager is logged in or the user is a
 				' superuser. Otherwise the row keeps the defaults from NewManagerRow.
 				If AmaState.CurrentManager Is Nothing OrElse AmaState.IsSuperuser Then
-					DBCommon.SetDbValue(managerRow, "lastname", _model.lastName.Trim(), DBCommon.DBTypeEnum.dtString)
-					DBCommon.SetDbValue(managerRow, "firstname", _model.firstName.Trim(), DBCommon.DBTypeEnum.dtString)
-					DBCommon.SetDbValue(managerRow, "middlename", _model.middleName.Trim(), DBCommon.DBTypeEnum.dtString)
-					DBCommon.SetDbValue(managerRow, "elrolor_regnum", _model.efrsb_numb.Trim(), DBCommon.DBTypeEnum.dtString)
+					DBCommon.SetDbValue(managerRow, "lastname", _model.lastName.Trim(), DBCommon.DBTypeEnum.String)
+					DBCommon.SetDbValue(managerRow, "firstname", _model.firstName.Trim(), DBCommon.DBTypeEnum.String)
+					DBCommon.SetDbValue(managerRow, "middlename", _model.middleName.Trim(), DBCommon.DBTypeEnum.String)
+					DBCommon.SetDbValue(managerRow, "elrolor_regnum", _model.efrsb_numb.Trim(), DBCommon.DBTypeEnum.String)
 
 					' Закрепленный адресс по умолчанию - Зарегистрированный
 					DBCommon.SetDbValue(managerRow, "default_post_address", 0)
@@ -452,9 +452,9 @@ Namespace ManagerProcedureForms
 					' sex is True when РодЧисло is 0, and False when the name cannot be analysed.
 					Dim declension As IСклоняемое = New Склонятель().Проанализировать(_model.fio)
 					If declension IsNot Nothing Then
-						DBCommon.SetDbValue(managerRow, "sex", declension.РодЧисло = 0, DBCommon.DBTypeEnum.dtBoolean)
+						DBCommon.SetDbValue(managerRow, "sex", declension.РодЧисло = 0, DBCommon.DBTypeEnum.Boolean)
 					Else
-						DBCommon.SetDbValue(managerRow, "sex", False, DBCommon.DBTypeEnum.dtBoolean)
+						DBCommon.SetDbValue(managerRow, "sex", False, DBCommon.DBTypeEnum.Boolean)
 					End If
 				End If
 

@@ -120,7 +120,7 @@ Namespace ManagerProcedureForms
 
             Dim managerProcedure As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(_manProcId)
 
-            DBCommon.SetDbValue(managerProcedure.ManagerProcedure(0), "declaration_date", sonDoc, DBCommon.DBTypeEnum.Date_)
+            DBCommon.SetDbValue(managerProcedure.ManagerProcedure(0), "declaration_date", sonDoc, DBCommon.DBTypeEnum.Date)
 
             ManagerProcedureBO.Update(managerProcedure, Nothing)
         End Sub
@@ -261,8 +261,8 @@ Namespace ManagerProcedureForms
                 mailOutRow = MailOutBO.NewMailOutRow(mailOutDs)
 
                 DBCommon.SetDbValue(mailOutRow, "manproc_id", FormatGuid(manProcId), DBCommon.DBTypeEnum.Guid)
-                DBCommon.SetDbValue(mailOutRow, "is_list", "False", DBCommon.DBTypeEnum.Bool)
-                DBCommon.SetDbValue(mailOutRow, "send_date", GetDate(sendDate.Date), DBCommon.DBTypeEnum.Date_)
+                DBCommon.SetDbValue(mailOutRow, "is_list", "False", DBCommon.DBTypeEnum.Boolean)
+                DBCommon.SetDbValue(mailOutRow, "send_date", GetDate(sendDate.Date), DBCommon.DBTypeEnum.Date)
                 DBCommon.SetDbValue(mailOutRow, "mail_number", CStr(IIf(Not String.IsNullOrEmpty(mailOutNumber), mailOutNumber, String.Empty)), DBCommon.DBTypeEnum.String)
                 DBCommon.SetDbValue(mailOutRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
                 DBCommon.SetDbValue(mailOutRow, "sender", CStr(IIf(Not String.IsNullOrEmpty(senderName), senderName, String.Empty)), DBCommon.DBTypeEnum.String)
@@ -270,7 +270,7 @@ Namespace ManagerProcedureForms
                 ' document_name is the document type followed by the bank name, for example
                 ' "Запрос в банк" plus a space and the bank name.
                 DBCommon.SetDbValue(mailOutRow, "document_name", CStr(IIf(Not String.IsNullOrEmpty(documentType), documentType & " " & bankName, "Запрос в банк")), DBCommon.DBTypeEnum.String)
-                DBCommon.SetDbValue(mailOutRow, "type_request", CStr(IIf(typeRequest > 0, typeRequest, String.Empty)), DBCommon.DBTypeEnum.Int)
+                DBCommon.SetDbValue(mailOutRow, "type_request", CStr(IIf(typeRequest > 0, typeRequest, String.Empty)), DBCommon.DBTypeEnum.Integer)
 
                 mailOutDs.MailOut.AddMailOutRow(mailOutRow)
 
@@ -515,8 +515,8 @@ Namespace ManagerProcedureForms
             Dim mailOutRow As MailOutDS.MailOutRow = MailOutBO.NewMailOutRow(mailOutDs)
 
             DBCommon.SetDbValue(mailOutRow, "manproc_id", FormatGuid(manProcId), DBCommon.DBTypeEnum.Guid)
-            DBCommon.SetDbValue(mailOutRow, "is_list", "False", DBCommon.DBTypeEnum.Bool)
-            DBCommon.SetDbValue(mailOutRow, "send_date", GetDate(sendDate.Date), DBCommon.DBTypeEnum.Date_)
+            DBCommon.SetDbValue(mailOutRow, "is_list", "False", DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(mailOutRow, "send_date", GetDate(sendDate.Date), DBCommon.DBTypeEnum.Date)
             DBCommon.SetDbValue(mailOutRow, "mail_number", mailOutNumberStr, DBCommon.DBTypeEnum.String)
             DBCommon.SetDbValue(mailOutRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
             DBCommon.SetDbValue(mailOutRow, "sender", senderNameStr, DBCommon.DBTypeEnum.String)
@@ -610,16 +610,16 @@ Namespace ManagerProcedureForms
 
             End Select
 
-            DBCommon.SetDbValue(mailOutRow, "type_request", CStr(typeRequest), DBCommon.DBTypeEnum.Int)
+            DBCommon.SetDbValue(mailOutRow, "type_request", CStr(typeRequest), DBCommon.DBTypeEnum.Integer)
 
             ' These codes and the ЕГРЮЛ and Коммерсант titles are kept out of the report. Every
             ' other code is marked for the report with a wording from GetReportString, which is
             ' empty for most codes. Code 1 (ИФНС), for example, gets include_report True and an
             ' empty report_string.
             If typeRequest = 5 OrElse typeRequest = 6 OrElse typeRequest = 7 OrElse typeRequest = 12 OrElse typeRequest = 15 OrElse typeRequest = 31 OrElse typeRequest = 33 OrElse documentNameStr.Equals("ЕГРЮЛ") OrElse documentNameStr.Equals("Коммерсант") Then
-                DBCommon.SetDbValue(mailOutRow, "include_report", "False", DBCommon.DBTypeEnum.Bool)
+                DBCommon.SetDbValue(mailOutRow, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
             Else
-                DBCommon.SetDbValue(mailOutRow, "include_report", "True", DBCommon.DBTypeEnum.Bool)
+                DBCommon.SetDbValue(mailOutRow, "include_report", "True", DBCommon.DBTypeEnum.Boolean)
                 DBCommon.SetDbValue(mailOutRow, "report_string", GetReportString(typeRequest, senderNameStr, docName), DBCommon.DBTypeEnum.String)
             End If
 
@@ -864,7 +864,7 @@ Namespace ManagerProcedureForms
                 .DebtorInfo = GetDebtorInfo(),
                 .ManagerInfo = GetManagerInfo(),
                 .ProcedureInfo = GetProcedureInfo(),
-                .DeclarationDate = CStr(IIf(IsDBNull(manProcRow("declaration_date")), String.Empty, DBCommon.StringDBValue(manProcRow, "declaration_date", DBCommon.DBTypeEnum.Date_))),
+                .DeclarationDate = CStr(IIf(IsDBNull(manProcRow("declaration_date")), String.Empty, DBCommon.StringDBValue(manProcRow, "declaration_date", DBCommon.DBTypeEnum.Date))),
                 .ReportingAccountingType = "1",
                 .IsSpouseRequest = _isSpouseRequest,
                 .MailOutMask = maskMailOut,

@@ -50,9 +50,9 @@ Public Class NewKindForm
             Dim cds As New OBVEVO.Data.CommitmentDS
             Dim dr As OBVEVO.Data.CommitmentDS.CommitmentRow = OBVEVO.Data.BO.CommitmentBO.NewCommitmentRow(cds)
             cds.Commitment.AddCommitmentRow(dr)
-            OBVEVO.Data.DBCommon.SetDbValue(dr, "commitment_name", Name, OBVEVO.Data.DBCommon.DBTypeEnum.Varchar)
+            OBVEVO.Data.DBCommon.SetDbValue(dr, "commitment_name", Name, OBVEVO.Data.DBCommon.DBTypeEnum.String)
             ' CStr of a Boolean gives True or False, which is passed as text for a bit column.
-            OBVEVO.Data.DBCommon.SetDbValue(dr, "non_voting", CStr(cbNonVoting.Checked), OBVEVO.Data.DBCommon.DBTypeEnum.Bit)
+            OBVEVO.Data.DBCommon.SetDbValue(dr, "non_voting", CStr(cbNonVoting.Checked), OBVEVO.Data.DBCommon.DBTypeEnum.Boolean)
             OBVEVO.Data.BO.CommitmentBO.Create(cds, Nothing)
         ElseIf ProcedureTypeLoc = "G" Then
             Dim gds As New OBVEVO.Data.ItemGroupDS

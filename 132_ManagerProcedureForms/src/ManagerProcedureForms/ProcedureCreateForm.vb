@@ -821,7 +821,7 @@ Namespace ManagerProcedureForms
                     ds.Contact.AddContactRow(row)
                     ' The court contact type is stored as the Guid built by ToGuid from the enum
                     ' value.
-                    DBCommon.SetDbValue(row, "type_id", ToGuid(DBCommon.ContactType.[Court]).ToString(), DBCommon.DBTypeEnum.GuidEnum)
+                    DBCommon.SetDbValue(row, "type_id", ToGuid(DBCommon.ContactType.[Court]).ToString(), DBCommon.DBTypeEnum.Guid)
                     DBCommon.SetDbValue(row, "lastname", court, DBCommon.DBTypeEnum.String)
                     Return ContactBO.Create(ds, Nothing)
                 Catch ex As Exception

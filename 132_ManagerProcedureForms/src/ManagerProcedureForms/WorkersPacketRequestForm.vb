@@ -97,7 +97,7 @@ Partial Public Class WorkersPacketRequestForm
             .ManagerInfo = getManagerFullInfo(),
             .ProcedureInfo = getProcedureInfo(),
             .RequestType = requestType,
-            .DeclarationDate = CStr(IIf(IsDBNull(manProcRow("declaration_date")), String.Empty, DBCommon.StringDBValue(manProcRow, "declaration_date", DBCommon.DBTypeEnum.dbtDate))),
+            .DeclarationDate = CStr(IIf(IsDBNull(manProcRow("declaration_date")), String.Empty, DBCommon.StringDBValue(manProcRow, "declaration_date", DBCommon.DBTypeEnum.Date))),
             .MailOutMask = If(manProcRow.Ismask_mail_outNull, String.Empty, manProcRow.mask_mail_out)
         }
 
@@ -973,22 +973,22 @@ Partial Public Class WorkersPacketRequestForm
         Dim madpouto As MailOutDS = New MailOutDS()
         Dim moutrowt As MailOutDS.MailOutRow = MailOutBO.NewMailOutRow(madpouto)
 
-        DBCommon.SetDbValue(moutrowt, "manproc_id", Util.FormatGuid(manProcId), DBCommon.DBTypeEnum.dbtUID)
+        DBCommon.SetDbValue(moutrowt, "manproc_id", Util.FormatGuid(manProcId), DBCommon.DBTypeEnum.Guid)
         ' Entered one by one, with no receipt date, and left out of the report.
-        DBCommon.SetDbValue(moutrowt, "is_list", "False", DBCommon.DBTypeEnum.dbtBoolean)
-        DBCommon.SetDbValue(moutrowt, "send_date", Util.GetDate(sendDate.Date, Util.DateFormat.dfDB), DBCommon.DBTypeEnum.dbtDate)
-        DBCommon.SetDbValue(moutrowt, "mail_number", documentNumberStr, DBCommon.DBTypeEnum.dbtString)
-        DBCommon.SetDbValue(moutrowt, "receipt_date", String.Empty, DBCommon.DBTypeEnum.dbtString)
-        DBCommon.SetDbValue(moutrowt, "sender", senderStr, DBCommon.DBTypeEnum.dbtString)
-        DBCommon.SetDbValue(moutrowt, "sender_address", senderAddressStr, DBCommon.DBTypeEnum.dbtString)
-        DBCommon.SetDbValue(moutrowt, "type_request", 0, DBCommon.DBTypeEnum.dbtEnum)
-        DBCommon.SetDbValue(moutrowt, "include_report", "False", DBCommon.DBTypeEnum.dbtBoolean)
-        DBCommon.SetDbValue(moutrowt, "document_name", documentName, DBCommon.DBTypeEnum.dbtString)
+        DBCommon.SetDbValue(moutrowt, "is_list", "False", DBCommon.DBTypeEnum.Boolean)
+        DBCommon.SetDbValue(moutrowt, "send_date", Util.GetDate(sendDate.Date, Util.DateFormat.dfDB), DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(moutrowt, "mail_number", documentNumberStr, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(moutrowt, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(moutrowt, "sender", senderStr, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(moutrowt, "sender_address", senderAddressStr, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(moutrowt, "type_request", 0, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(moutrowt, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
+        DBCommon.SetDbValue(moutrowt, "document_name", documentName, DBCommon.DBTypeEnum.String)
 
         Dim typeEnvelope As String = Settings.Instance.AMailRegistryTypeEnvelope
         ' The envelope type is set only when configured. Otherwise the row keeps its default.
         If Not String.IsNullOrEmpty(typeEnvelope) Then
-            DBCommon.SetDbValue(moutrowt, "type_envelope", typeEnvelope, DBCommon.DBTypeEnum.dbtString)
+            DBCommon.SetDbValue(moutrowt, "type_envelope", typeEnvelope, DBCommon.DBTypeEnum.String)
         End If
 
         madpouto.MailOut.AddMailOutRow(moutrowt)

@@ -150,7 +150,7 @@ Namespace CreditorClaims
 				Dim objAccount As AccountDS.AccountDataTable = Me.m_AccountDS.Account
 				' Устанавилаем общие поля для новой записи
 				If bNew Then
-					DBCommon.SetDbValue(accountRow, "manproc_id", Util.FormatGuid(m_ManProcId), DBTypeEnum.GUID)
+					DBCommon.SetDbValue(accountRow, "manproc_id", Util.FormatGuid(m_ManProcId), DBTypeEnum.Guid)
 					If txtName.Text.ToLower.Trim.Contains("основной") Then
 						Dim accounts As AccountDS.AccountDataTable = BO.AccountBO.GetAll(m_ManProcId, Nothing).Account
 						If accounts.FirstOrDefault(Function(account) account.is_main) Is Nothing Then

@@ -47,10 +47,10 @@ Partial Public Class AccountTransactionForm
                 SetDbValue(transRow, "amount", Double.Parse(tbAmount.Text, NumberStyles.Currency).ToString, DBTypeEnum.Double)
                 SetDbValue(transRow, "subcategory", tbSubcategory.Text, DBTypeEnum.String)
 
-                SetDbValue(transRow, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Bool)
-                SetDbValue(transRow, "income_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Bool)
+                SetDbValue(transRow, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Boolean)
+                SetDbValue(transRow, "income_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Boolean)
                 ' The row stores the opposite of the checkbox.
-                SetDbValue(transRow, "show_in_report", Not cbReportShown.Checked, DBTypeEnum.Bool)
+                SetDbValue(transRow, "show_in_report", Not cbReportShown.Checked, DBTypeEnum.Boolean)
 
             Case AccountingTypeEnum.Outcome
                 SetDbValue(transRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, NameIdComboItem).ID), DBTypeEnum.Guid)
@@ -59,7 +59,7 @@ Partial Public Class AccountTransactionForm
                 SetDbValue(transRow, "amount", "-" + Double.Parse(tbAmount.Text.Trim, NumberStyles.Currency).ToString, DBTypeEnum.Double)
                 SetDbValue(transRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.String)
 
-                SetDbValue(transRow, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Bool)
+                SetDbValue(transRow, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Boolean)
 
                 ' A claim id is created only for a new outcome with no claim linked yet, and only
                 ' when a queue is chosen. newClaimId is ByRef so the caller gets it back; it stays
@@ -70,7 +70,7 @@ Partial Public Class AccountTransactionForm
                     SetDbValue(transRow, "cur_claim_id", newClaimId.ToString, DBTypeEnum.Guid)
                 End If
 
-                SetDbValue(transRow, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Bool)
+                SetDbValue(transRow, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Boolean)
             Case AccountingTypeEnum.Transfer
                 ' A transfer needs a second row at index 1 of the table. The indexer throws if
                 ' there is none.
@@ -92,12 +92,12 @@ Partial Public Class AccountTransactionForm
                     SetDbValue(transactionRow2nd, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, NameIdComboItem).ID), DBTypeEnum.Guid)
                     SetDbValue(transactionRow2nd, "amount", tbAmount.Text, DBTypeEnum.Double)
 
-                    SetDbValue(transRow, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Bool)
-                    SetDbValue(transactionRow2nd, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Bool)
+                    SetDbValue(transRow, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Boolean)
+                    SetDbValue(transactionRow2nd, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Boolean)
                     SetDbValue(transRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.String)
 
-                    SetDbValue(transRow, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Bool)
-                    SetDbValue(transactionRow2nd, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Bool)
+                    SetDbValue(transRow, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Boolean)
+                    SetDbValue(transactionRow2nd, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Boolean)
 
                     If DebtorAccSource.DebtorAccount Is Nothing Then
 
@@ -115,12 +115,12 @@ Partial Public Class AccountTransactionForm
                     SetDbValue(transRow, "amount", Double.Parse(tbAmount.Text, NumberStyles.Currency).ToString, DBTypeEnum.Double)
                     SetDbValue(transactionRow2nd, "account_id", Util.FormatGuid(CType(cmbAccountSource.SelectedItem, NameIdComboItem).ID), DBTypeEnum.Guid)
                     SetDbValue(transactionRow2nd, "amount", "-" + tbAmount.Text.Trim, DBTypeEnum.Double)
-                    SetDbValue(transRow, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Bool)
-                    SetDbValue(transactionRow2nd, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Bool)
+                    SetDbValue(transRow, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Boolean)
+                    SetDbValue(transactionRow2nd, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Boolean)
                     SetDbValue(transRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.String)
 
-                    SetDbValue(transRow, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Bool)
-                    SetDbValue(transactionRow2nd, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Bool)
+                    SetDbValue(transRow, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Boolean)
+                    SetDbValue(transactionRow2nd, "is_outcome_on_procedure", cbOutcomeOnProcedure.Checked, DBTypeEnum.Boolean)
                     If DebtorAccSource.DebtorAccount Is Nothing Then
                         transactionRow2nd.Setdeptor_account_idNull()
                     Else

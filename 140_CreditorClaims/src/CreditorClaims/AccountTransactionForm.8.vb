@@ -182,10 +182,10 @@ Partial Public Class AccountTransactionForm
             Else
                 claimText = claimText & ", оплата за счет средств АУ"
             End If
-            SetDbValue(claimRow, "claim", claimText, DBTypeEnum.varchar)
+            SetDbValue(claimRow, "claim", claimText, DBTypeEnum.String)
         Else
             ' Иное – в текущее
-            SetDbValue(claimRow, "claim", claimText, DBTypeEnum.varchar)
+            SetDbValue(claimRow, "claim", claimText, DBTypeEnum.String)
         End If
 
         If _contactId.Equals(Guid.Empty) Then
@@ -202,9 +202,9 @@ Partial Public Class AccountTransactionForm
         SetDbValue(claimRow, "claim_date", mtbPaymentDate.Text, DBTypeEnum.Date)
         SetDbValue(claimRow, "claim_sum", tbAmount.Text, DBTypeEnum.Currency)
         If Not String.IsNullOrEmpty(cmbCategory.Text) Then
-            SetDbValue(claimRow, "commitment", cmbCategory.Text, DBTypeEnum.varchar)
+            SetDbValue(claimRow, "commitment", cmbCategory.Text, DBTypeEnum.String)
         Else
-            SetDbValue(claimRow, "commitment", listDebit.ComboBox.Text, DBTypeEnum.varchar)
+            SetDbValue(claimRow, "commitment", listDebit.ComboBox.Text, DBTypeEnum.String)
         End If
         claimRow.Setperc_rateNull()
         claimRow.Setperc_periodNull()

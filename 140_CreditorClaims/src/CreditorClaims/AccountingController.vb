@@ -639,11 +639,11 @@ Public Class AccountingController
                             For Each accountTransactionRow As AccountDS.AccountTransactionRow In AcctrensDs.AccountTransaction
                                 ' Every row of the entry gets the same document data. Both
                                 ' transaction_date and payment_date move to the document date.
-                                DBCommon.SetDbValue(accountTransactionRow, "outcome_is_confirmed", True, DBCommon.DBTypeEnum.BooleanType)
-                                DBCommon.SetDbValue(accountTransactionRow, "docnum", SelectDocument.DocumentNumber, DBCommon.DBTypeEnum.StringType)
-                                DBCommon.SetDbValue(accountTransactionRow, "doctype", SelectDocument.DocumentType, DBCommon.DBTypeEnum.StringType)
-                                DBCommon.SetDbValue(accountTransactionRow, "transaction_date", SelectDocument.TransactionDate, DBCommon.DBTypeEnum.DateType)
-                                DBCommon.SetDbValue(accountTransactionRow, "payment_date", SelectDocument.TransactionDate, DBCommon.DBTypeEnum.DateType)
+                                DBCommon.SetDbValue(accountTransactionRow, "outcome_is_confirmed", True, DBCommon.DBTypeEnum.Boolean)
+                                DBCommon.SetDbValue(accountTransactionRow, "docnum", SelectDocument.DocumentNumber, DBCommon.DBTypeEnum.String)
+                                DBCommon.SetDbValue(accountTransactionRow, "doctype", SelectDocument.DocumentType, DBCommon.DBTypeEnum.String)
+                                DBCommon.SetDbValue(accountTransactionRow, "transaction_date", SelectDocument.TransactionDate, DBCommon.DBTypeEnum.Date)
+                                DBCommon.SetDbValue(accountTransactionRow, "payment_date", SelectDocument.TransactionDate, DBCommon.DBTypeEnum.Date)
                             Next
 
                             ' Entries are saved before the history is touched. The claim history

@@ -77,25 +77,25 @@ Namespace CreditorClaims
         Dim dt As MailOutDS.MailOutDataTable = ds.MailOut
 
         DBCommon.SetDbValue(dr, "manproc_id", Util.FormatGuid(_managerProcedureId), DBCommon.DBTypeEnum.Guid)
-        DBCommon.SetDbValue(dr, "is_list", "False", DBCommon.DBTypeEnum.Bool)
+        DBCommon.SetDbValue(dr, "is_list", "False", DBCommon.DBTypeEnum.Boolean)
 
         ' For this template the caller's DocumentName is ignored and a fixed title is stored
         ' instead.
         If documentTypeId.Equals(New Guid("0000294B-0000-0000-0000-000000000000")) Then
-            DBCommon.SetDbValue(dr, "document_name", "Ходатайство об истребовании у должника документов и сведений об имеющемся имуществе", DBCommon.DBTypeEnum.varchar)
+            DBCommon.SetDbValue(dr, "document_name", "Ходатайство об истребовании у должника документов и сведений об имеющемся имуществе", DBCommon.DBTypeEnum.String)
         Else
-            DBCommon.SetDbValue(dr, "document_name", DocumentName, DBCommon.DBTypeEnum.varchar)
+            DBCommon.SetDbValue(dr, "document_name", DocumentName, DBCommon.DBTypeEnum.String)
         End If
 
         ' Only the date part is kept, so the time of SendDate is dropped.
         DBCommon.SetDbValue(dr, "send_date", Util.GetDate(SendDate.Date, CType(0, Util.DateFormat)), DBCommon.DBTypeEnum.[Date])
-        DBCommon.SetDbValue(dr, "mail_number", MailNumber, DBCommon.DBTypeEnum.varchar)
-        DBCommon.SetDbValue(dr, "receipt_date", String.Empty, DBCommon.DBTypeEnum.varchar)
+        DBCommon.SetDbValue(dr, "mail_number", MailNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(dr, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
 
         DBCommon.SetDbValue(dr, "original_document_id", Util.FormatGuid(originalDocumentId), DBCommon.DBTypeEnum.Guid)
 
-        DBCommon.SetDbValue(dr, "sender", senderName, DBCommon.DBTypeEnum.varchar)
-        DBCommon.SetDbValue(dr, "sender_address", senderAddress, DBCommon.DBTypeEnum.varchar)
+        DBCommon.SetDbValue(dr, "sender", senderName, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(dr, "sender_address", senderAddress, DBCommon.DBTypeEnum.String)
 
         Dim ma As Guid
         Dim sbStr As New System.Text.StringBuilder
@@ -120,10 +120,10 @@ Namespace CreditorClaims
         ' The report flag is set only when one of the three templates above produced wording, and
         ' it is explicitly false otherwise.
         If sbStr.Length > 0 Then
-            DBCommon.SetDbValue(dr, "include_report", True, DBCommon.DBTypeEnum.Bool)
-            DBCommon.SetDbValue(dr, "report_string", sbStr.ToString, DBCommon.DBTypeEnum.varchar)
+            DBCommon.SetDbValue(dr, "include_report", True, DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(dr, "report_string", sbStr.ToString, DBCommon.DBTypeEnum.String)
         Else
-            DBCommon.SetDbValue(dr, "include_report", False, DBCommon.DBTypeEnum.Bool)
+            DBCommon.SetDbValue(dr, "include_report", False, DBCommon.DBTypeEnum.Boolean)
         End If
 
         ' The request type is set here in stages, and each later stage wins. The template sets it
@@ -132,19 +132,19 @@ Namespace CreditorClaims
         Select Case documentTypeId
             Case DBCommon.GetGuid(DBCommon.TplDocumentID.MhkbI),
                  DBCommon.GetGuid(DBCommon.TplDocumentID.MhkbII)
-                DBCommon.SetDbValue(dr, "type_request", DBCommon.RequestTypeEnum.Third, DBCommon.DBTypeEnum.smallint)
+                DBCommon.SetDbValue(dr, "type_request", DBCommon.RequestTypeEnum.Third, DBCommon.DBTypeEnum.SmallInt)
             Case DBCommon.GetGuid(DBCommon.TplDocumentID.UvedomlenieOPeredacheMnojjestvennyxPrav)
-                DBCommon.SetDbValue(dr, "type_request", DBCommon.RequestTypeEnum.Right, DBCommon.DBTypeEnum.smallint)
+                DBCommon.SetDbValue(dr, "type_request", DBCommon.RequestTypeEnum.Right, DBCommon.DBTypeEnum.SmallInt)
             Case DBCommon.GetGuid(DBCommon.TplDocumentID.NotificationAboutIntentionsToSal)
-                DBCommon.SetDbValue(dr, "type_request", DBCommon.RequestTypeEnum.SaleIntention, DBCommon.DBTypeEnum.smallint)
+                DBCommon.SetDbValue(dr, "type_request", DBCommon.RequestTypeEnum.SaleIntention, DBCommon.DBTypeEnum.SmallInt)
             Case Else
-                DBCommon.SetDbValue(dr, "type_request", DBCommon.RequestTypeEnum.None, DBCommon.DBTypeEnum.smallint)
+                DBCommon.SetDbValue(dr, "type_request", DBCommon.RequestTypeEnum.None, DBCommon.DBTypeEnum.SmallInt)
         End Select
 
         Dim mozgnew As Regex = New Regex("^ходатайство", RegexOptions.IgnoreCase)
         Dim dv = mozgnew.IsMatch(dr.document_name)
         If dv = True Then
-            DBCommon.SetDbValue(dr, "type_request", CInt(DBCommon.RequestTypeEnum.Approach).ToString, DBCommon.DBTypeEnum.smallint)
+            DBCommon.SetDbValue(dr, "type_request", CInt(DBCommon.RequestTypeEnum.Approach).ToString, DBCommon.DBTypeEnum.SmallInt)
         End If
 
         ApplyRequestDefaults(dr, documentTypeId)
@@ -274,11 +274,11 @@ Namespace CreditorClaims
         Dim dt As MailOtherDS.MailOtherDataTable = ds.MailOther
 
         DBCommon.SetDbValue(dr, "manproc_id", Util.FormatGuid(_managerProcedureId), DBCommon.DBTypeEnum.Guid)
-        DBCommon.SetDbValue(dr, "document_name", DocumentName, DBCommon.DBTypeEnum.varchar)
+        DBCommon.SetDbValue(dr, "document_name", DocumentName, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(dr, "send_date", Util.GetDate(SendDate.Date, CType(0, Util.DateFormat)), DBCommon.DBTypeEnum.[Date])
-        DBCommon.SetDbValue(dr, "mail_number", MailNumber.ToString, DBCommon.DBTypeEnum.varchar)
+        DBCommon.SetDbValue(dr, "mail_number", MailNumber.ToString, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(dr, "original_document_id", Util.FormatGuid(originalDocumentId), DBCommon.DBTypeEnum.Guid)
-        DBCommon.SetDbValue(dr, "document_type", CInt(DBCommon.OtherDocumentTypeEnum.Correspondence).ToString, DBCommon.DBTypeEnum.int)
+        DBCommon.SetDbValue(dr, "document_type", CInt(DBCommon.OtherDocumentTypeEnum.Correspondence).ToString, DBCommon.DBTypeEnum.Integer)
         dt.AddMailOtherRow(dr)
 
         res = New MailOutResult(dr.mail_id, "________________")

@@ -51,11 +51,11 @@ Partial Public Class ActionDocumentForm
 
         Select Case templateId
             Case DBCommon.GetGuid(DBCommon.TplDocumentID.TplFAU_Jkh), DBCommon.GetGuid(DBCommon.TplDocumentID.TplGAU_Jkh)
-                DBCommon.SetDbValue(availableMailOutRow, "type_request", CInt(MailOutDAO.TypeDocument.Заявление_ходатайство), DBCommon.DBTypeEnum.Int)
+                DBCommon.SetDbValue(availableMailOutRow, "type_request", CInt(MailOutDAO.TypeDocument.Заявление_ходатайство), DBCommon.DBTypeEnum.Integer)
             Case DBCommon.GetGuid(DBCommon.TplDocumentID.TplTextZPDJkh)
-                DBCommon.SetDbValue(availableMailOutRow, "type_request", CInt(MailOutDAO.TypeDocument.Жалоба), DBCommon.DBTypeEnum.Int)
+                DBCommon.SetDbValue(availableMailOutRow, "type_request", CInt(MailOutDAO.TypeDocument.Жалоба), DBCommon.DBTypeEnum.Integer)
             Case DBCommon.GetGuid(DBCommon.TplDocumentID.tplAdminLawsuit_Jkh)
-                DBCommon.SetDbValue(availableMailOutRow, "type_request", CInt(MailOutDAO.TypeDocument.Административный_иск), DBCommon.DBTypeEnum.Int)
+                DBCommon.SetDbValue(availableMailOutRow, "type_request", CInt(MailOutDAO.TypeDocument.Административный_иск), DBCommon.DBTypeEnum.Integer)
         End Select
 
         ' This runs after the template Select, so a name starting with "ходатайство"

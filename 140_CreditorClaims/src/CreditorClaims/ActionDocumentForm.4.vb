@@ -329,7 +329,7 @@ Partial Public Class ActionDocumentForm
                             Dim doc As MailOutDS = BO.MailOutBO.GetById(info_mail_out.MailOutId)
                             Dim row As MailOutDS.MailOutRow = doc.MailOut.FindBymail_id(info_mail_out.MailOutId)
 
-                            DBCommon.SetDbValue(row, "original_document_id", Util.FormatGuid(documentArchiveId.Value), DBCommon.DBTypeEnum.GUID)
+                            DBCommon.SetDbValue(row, "original_document_id", Util.FormatGuid(documentArchiveId.Value), DBCommon.DBTypeEnum.Guid)
                             MailOutBO.Update(doc, Nothing, Nothing)
 
                             ' Reset mail_out to the blank placeholder so the next document
@@ -393,7 +393,7 @@ Partial Public Class ActionDocumentForm
                                 Dim doc As MailOrderDS = BO.MailOrderBO.GetById(info_mail_out.MailOutId)
                                 Dim row As MailOrderDS.MailOrderRow = doc.MailOrder.FindBymail_id(info_mail_out.MailOutId)
 
-                                DBCommon.SetDbValue(row, "original_document_id", Util.FormatGuid(documentArchiveId.Value), DBCommon.DBTypeEnum.GUID)
+                                DBCommon.SetDbValue(row, "original_document_id", Util.FormatGuid(documentArchiveId.Value), DBCommon.DBTypeEnum.Guid)
                                 BO.MailOrderBO.Update(doc)
 
                             Case MailType.Mailout
@@ -401,7 +401,7 @@ Partial Public Class ActionDocumentForm
                                 Dim doc As MailOutDS = BO.MailOutBO.GetById(info_mail_out.MailOutId)
                                 Dim row As MailOutDS.MailOutRow = doc.MailOut.FindBymail_id(info_mail_out.MailOutId)
 
-                                DBCommon.SetDbValue(row, "original_document_id", Util.FormatGuid(documentArchiveId.Value), DBCommon.DBTypeEnum.GUID)
+                                DBCommon.SetDbValue(row, "original_document_id", Util.FormatGuid(documentArchiveId.Value), DBCommon.DBTypeEnum.Guid)
                                 BO.MailOutBO.Update(doc, Nothing, Nothing)
 
                             Case MailType.CourtDelivery
@@ -409,7 +409,7 @@ Partial Public Class ActionDocumentForm
                                 Dim doc As MailOtherDS = BO.MailOtherBO.GetById(info_mail_out.MailOutId)
                                 Dim row As MailOtherDS.MailOtherRow = doc.MailOther.FindBymail_id(info_mail_out.MailOutId)
 
-                                DBCommon.SetDbValue(row, "original_document_id", Util.FormatGuid(documentArchiveId.Value), DBCommon.DBTypeEnum.GUID)
+                                DBCommon.SetDbValue(row, "original_document_id", Util.FormatGuid(documentArchiveId.Value), DBCommon.DBTypeEnum.Guid)
                                 BO.MailOtherBO.Update(doc)
 
                         End Select

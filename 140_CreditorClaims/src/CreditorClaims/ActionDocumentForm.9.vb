@@ -528,13 +528,13 @@ Partial Public Class ActionDocumentForm
             Dim pdrow As MailOrderDS.MailOrderRow = MailOrderBO.NewMailOrderRow(pddata)
             Dim pdtable As MailOrderDS.MailOrderDataTable = pddata.MailOrder
 
-            DBCommon.SetDbValue(pdrow, "manproc_id", Util.FormatGuid(_managerProcedureId), DBCommon.DBTypeEnum.GuidType)
-            DBCommon.SetDbValue(pdrow, "document_name", documentName, DBCommon.DBTypeEnum.StringType)
+            DBCommon.SetDbValue(pdrow, "manproc_id", Util.FormatGuid(_managerProcedureId), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(pdrow, "document_name", documentName, DBCommon.DBTypeEnum.String)
             ' Only the date part of createdDate is stored as send_date.
-            DBCommon.SetDbValue(pdrow, "send_date", Util.GetDate(createdDate.Date, Util.DateFormat.Short), DBCommon.DBTypeEnum.DateTimeType)
-            DBCommon.SetDbValue(pdrow, "mail_number", mail_number.ToString, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(pdrow, "original_document_id", Util.FormatGuid(archive_id), DBCommon.DBTypeEnum.GuidType)
-            DBCommon.SetDbValue(pdrow, "document_type", 4.ToString, DBCommon.DBTypeEnum.IntType)
+            DBCommon.SetDbValue(pdrow, "send_date", Util.GetDate(createdDate.Date, Util.DateFormat.Short), DBCommon.DBTypeEnum.DateTime)
+            DBCommon.SetDbValue(pdrow, "mail_number", mail_number.ToString, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(pdrow, "original_document_id", Util.FormatGuid(archive_id), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(pdrow, "document_type", 4.ToString, DBCommon.DBTypeEnum.Integer)
 
             pdtable.AddMailOrderRow(pdrow)
             ' Built from the new row's mail_id before Create runs; the number stays a placeholder

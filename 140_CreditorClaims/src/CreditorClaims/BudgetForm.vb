@@ -599,7 +599,7 @@ Public Class BudgetForm
         Dim mbudget As BudgetDS.BudgetRow = mBudgetData.Budget(0)
         ' An invalid or incomplete composition date is saved as null rather than rejected.
         If OBVEVO.Common.Validation.ValidationContext.DateIsValid(Me.mtbDateModif, False) Then
-            DBCommon.SetDbValue(mbudget, "date_composition", Me.mtbDateModif.Text, DBCommon.DBTypeEnum.mDate)
+            DBCommon.SetDbValue(mbudget, "date_composition", Me.mtbDateModif.Text, DBCommon.DBTypeEnum.Date)
         Else
             mbudget.Setdate_compositionNull()
         End If

@@ -60,8 +60,8 @@ Public Class BuildingPropertiesForm
         If newObject Then
             dataset = New BuildingDS()
             Dim brow As BuildingDS.BuildingRow = BuildingBO.NewBuildingRow(dataset)
-            DBCommon.SetDbValue(brow, "manproc_id", Util.FormatGuid(procId), DBCommon.DBTypeEnum.Uniqueidentifier)
-            DBCommon.SetDbValue(brow, "number", CStr(BuildingBO.GetNextBuildingNumber(procId)), DBCommon.DBTypeEnum.Int)
+            DBCommon.SetDbValue(brow, "manproc_id", Util.FormatGuid(procId), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(brow, "number", CStr(BuildingBO.GetNextBuildingNumber(procId)), DBCommon.DBTypeEnum.Integer)
             dataset.Building.AddBuildingRow(brow)
             tbName.Select()
         Else
@@ -155,7 +155,7 @@ Public Class BuildingPropertiesForm
 
     Private Sub SaveToDataset()
         Dim brow As BuildingDS.BuildingRow = BuildingRow
-        DBCommon.SetDbValue(brow, "number", tbNumber.Text, DBCommon.DBTypeEnum.Int)
+        DBCommon.SetDbValue(brow, "number", tbNumber.Text, DBCommon.DBTypeEnum.Integer)
         DBCommon.SetDbValue(brow, "name", tbName.Text, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(brow, "post_index", txtPostIndex1.Text, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(brow, "province", cbRegion1.Text, DBCommon.DBTypeEnum.String)

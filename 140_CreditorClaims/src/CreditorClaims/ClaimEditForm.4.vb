@@ -249,7 +249,7 @@ Partial Public Class ClaimEditForm
         Else
             newClaim.Setclaim_dateNull()
         End If
-        DBCommon.SetDbValue(newClaim, "claim_sum", txtClaimSum.Text, DBCommon.DBTypeEnum.MoneyTxt)
+        DBCommon.SetDbValue(newClaim, "claim_sum", txtClaimSum.Text, DBCommon.DBTypeEnum.Currency)
         DBCommon.SetDbValue(newClaim, "commitment", cbCommitment.Text, DBCommon.DBTypeEnum.String)
         newClaim._queue = _queue
 

@@ -244,7 +244,7 @@ Partial Public Class ClaimEditForm
             GetClaimRow.include = True
             DBCommon.SetDbValue(GetClaimRow, "claim_date", mtbClaimDate.Text, DBCommon.DBTypeEnum.Date)
             DBCommon.SetDbValue(GetClaimRow, "claim_sum", txtClaimSum.Text, DBCommon.DBTypeEnum.Decimal)
-            DBCommon.SetDbValue(GetClaimRow, "number_line", txtNumberLine.Text, DBCommon.DBTypeEnum.Int)
+            DBCommon.SetDbValue(GetClaimRow, "number_line", txtNumberLine.Text, DBCommon.DBTypeEnum.Integer)
             DBCommon.SetDbValue(GetClaimRow, "commitment", cbCommitment.Text, DBCommon.DBTypeEnum.String)
             GetClaimRow._queue = _queue
             GetClaimRow.Setclaim_ref_idNull()

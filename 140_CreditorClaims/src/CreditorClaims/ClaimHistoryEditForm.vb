@@ -203,10 +203,10 @@ Public Class ClaimHistoryEditForm
         chkCreateArch_CheckedChanged(Nothing, Nothing)
         txtLinkToNext.ReadOnly = IsNew
 
-        Me.txtNumberLine.Text = DBCommon.StringDBValue(rowHist, "number_line", DBCommon.DBTypeEnum.dtText)
-        Me.mtbDateIn.Text = DBCommon.StringDBValue(rowHist, "date_in", DBCommon.DBTypeEnum.dtDate)
-        Me.mtbDatePaid.Text = DBCommon.StringDBValue(rowHist, "date_paid", DBCommon.DBTypeEnum.dtDate)
-        Me.txtSumPaid.Text = DBCommon.StringDBValue(rowHist, "sum_paid", DBCommon.DBTypeEnum.dtCurrency)
+        Me.txtNumberLine.Text = DBCommon.StringDBValue(rowHist, "number_line", DBCommon.DBTypeEnum.String)
+        Me.mtbDateIn.Text = DBCommon.StringDBValue(rowHist, "date_in", DBCommon.DBTypeEnum.Date)
+        Me.mtbDatePaid.Text = DBCommon.StringDBValue(rowHist, "date_paid", DBCommon.DBTypeEnum.Date)
+        Me.txtSumPaid.Text = DBCommon.StringDBValue(rowHist, "sum_paid", DBCommon.DBTypeEnum.Currency)
 
         Dim percentRest As Decimal
         percentRest = _ClaimTotalCalc.GetHistoryPercent(rowHist, _rowClaim._queue, _rowClaim._part)
@@ -223,9 +223,9 @@ Public Class ClaimHistoryEditForm
         Me.txtPercent.Text = OldPercent
         Me.txtSumRest.Text = GetNewSumRest()
 
-        Me.txtComment.Text = DBCommon.StringDBValue(rowHist, "comment", DBCommon.DBTypeEnum.dtString)
-        Me.txtNote.Text = DBCommon.StringDBValue(rowHist, "note", DBCommon.DBTypeEnum.dtString)
-        Me.txtLinkToNext.Text = DBCommon.StringDBValue(rowHist, "link_to_next", DBCommon.DBTypeEnum.dtString)
+        Me.txtComment.Text = DBCommon.StringDBValue(rowHist, "comment", DBCommon.DBTypeEnum.String)
+        Me.txtNote.Text = DBCommon.StringDBValue(rowHist, "note", DBCommon.DBTypeEnum.String)
+        Me.txtLinkToNext.Text = DBCommon.StringDBValue(rowHist, "link_to_next", DBCommon.DBTypeEnum.String)
 
         ' True for the current entry, whose hist_id equals root_id, and false for an archived
         ' change record.
@@ -418,9 +418,9 @@ Public Class ClaimHistoryEditForm
 
             ' This restores the saved number. While a change record is being made, the original
             ' number stays read-only and the new one goes in txtNumberLineNext.
-            Me.txtNumberLine.Text = DBCommon.StringDBValue(rowHist, "number_line", DBCommon.DBTypeEnum.dtText)
+            Me.txtNumberLine.Text = DBCommon.StringDBValue(rowHist, "number_line", DBCommon.DBTypeEnum.String)
         Else
-            Me.mtbDateIn.Text = DBCommon.StringDBValue(rowHist, "date_in", DBCommon.DBTypeEnum.dtDate)
+            Me.mtbDateIn.Text = DBCommon.StringDBValue(rowHist, "date_in", DBCommon.DBTypeEnum.Date)
 
             Me.txtNumberLineNext.Clear()
         End If
@@ -530,22 +530,22 @@ Public Class ClaimHistoryEditForm
 
 
             If txtNumberLineNext.Enabled Then
-                DBCommon.SetDbValue(rowHist, "number_line", txtNumberLineNext.Text, DBCommon.DBTypeEnum.dtText)
+                DBCommon.SetDbValue(rowHist, "number_line", txtNumberLineNext.Text, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(rowHist, "number_line", txtNumberLine.Text, DBCommon.DBTypeEnum.dtText)
+                DBCommon.SetDbValue(rowHist, "number_line", txtNumberLine.Text, DBCommon.DBTypeEnum.String)
             End If
-            DBCommon.SetDbValue(rowHist, "date_paid", mtbDatePaid.Text, DBCommon.DBTypeEnum.dtDate)
-            DBCommon.SetDbValue(rowHist, "comment", txtComment.Text, DBCommon.DBTypeEnum.dtString)
-            DBCommon.SetDbValue(rowHist, "note", txtNote.Text, DBCommon.DBTypeEnum.dtString)
-            DBCommon.SetDbValue(rowHist, "link_to_next", txtLinkToNext.Text, DBCommon.DBTypeEnum.dtString)
-            DBCommon.SetDbValue(rowHist, "date_in", mtbDateIn.Text, DBCommon.DBTypeEnum.dtDate)
-            DBCommon.SetDbValue(rowHist, "sum_paid", txtSumPaid.Text, DBCommon.DBTypeEnum.dtCurrency)
+            DBCommon.SetDbValue(rowHist, "date_paid", mtbDatePaid.Text, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(rowHist, "comment", txtComment.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(rowHist, "note", txtNote.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(rowHist, "link_to_next", txtLinkToNext.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(rowHist, "date_in", mtbDateIn.Text, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(rowHist, "sum_paid", txtSumPaid.Text, DBCommon.DBTypeEnum.Currency)
 
             Dim NewRest As Double = Double.Parse(txtSumRest.Text, System.Globalization.NumberStyles.Currency)
             ' The stored remainder is the shown remainder minus this payment; for example, a shown
             ' 1 000,00 with 300,00 paid stores 700,00. For edits, GetSum has already added the
             ' row's own sum_paid back, so the shown value is the remainder before this payment.
-            DBCommon.SetDbValue(rowHist, "sum_rest", CStr(NewRest - rowHist.sum_paid), DBCommon.DBTypeEnum.dtCurrency)
+            DBCommon.SetDbValue(rowHist, "sum_rest", CStr(NewRest - rowHist.sum_paid), DBCommon.DBTypeEnum.Currency)
 
             ' The field holds a percentage and the row a fraction, so "12,5" is stored as 0.125.
             ' It is parsed with the current culture.

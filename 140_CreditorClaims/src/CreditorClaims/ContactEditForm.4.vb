@@ -102,7 +102,7 @@ Partial Public Class ContactEditForm
             SetDbValue(rowContact, "director", txtDirector.Text, DBTypeEnum.String)
 
             'Пол
-            SetDbValue(rowContact, "sex", rMale.Checked.ToString(), DBTypeEnum.Bool)
+            SetDbValue(rowContact, "sex", rMale.Checked.ToString(), DBTypeEnum.Boolean)
 
             'Адрес
             SetDbValue(rowContact, "post_index", tbPostIndex.Text, DBTypeEnum.String)
@@ -139,7 +139,7 @@ Partial Public Class ContactEditForm
             SetDbValue(rowContact, "passport_given", txtPassportGiven.Text, DBTypeEnum.String)
 
             'Банковский счет
-            SetDbValue(rowContact, "bank_is_structured", CStr(rbBankStructured.Checked), DBTypeEnum.Bool)
+            SetDbValue(rowContact, "bank_is_structured", CStr(rbBankStructured.Checked), DBTypeEnum.Boolean)
             ' The order of these three blocks matters because later writes win. firstname may be
             ' set from txtBIK, then from txtKod, then from tbFirstName. middlename is set from
             ' txtKod and then replaced for persons.
@@ -197,7 +197,7 @@ Partial Public Class ContactEditForm
             End If
 
             'Аккредитация на УТП
-            SetDbValue(rowContact, "isAccredited", cbIsAccredited.Checked.ToString(), DBTypeEnum.Bool)
+            SetDbValue(rowContact, "isAccredited", cbIsAccredited.Checked.ToString(), DBTypeEnum.Boolean)
         End With
         Return rowContact
     End Function
@@ -210,7 +210,7 @@ Partial Public Class ContactEditForm
     Private Sub FillRegionFields(row As ContactDS.ContactRow, combo As ComboBox, regionColumn As String, idColumn As String)
         If combo.SelectedIndex <> -1 Then
             ' SelectedValue must be a code string that converts to Int32.
-            SetDbValue(row, idColumn, CType(combo.SelectedValue, String), DBTypeEnum.Int32)
+            SetDbValue(row, idColumn, CType(combo.SelectedValue, String), DBTypeEnum.Integer)
             Dim regionName As String = RegionAddressHelper.RegionByCode(CInt(combo.SelectedValue))
             If String.IsNullOrEmpty(regionName) Then
                 regionName = String.Empty
@@ -224,7 +224,7 @@ Partial Public Class ContactEditForm
             If Not String.IsNullOrEmpty(code) Then
                 Dim id As Integer = -1
                 If Int32.TryParse(code, id) Then
-                    SetDbValue(row, idColumn, CStr(id), DBTypeEnum.Int32)
+                    SetDbValue(row, idColumn, CStr(id), DBTypeEnum.Integer)
                     Dim name As String = RegionAddressHelper.RegionByCode(id)
                     If String.IsNullOrEmpty(name) Then
                         name = String.Empty

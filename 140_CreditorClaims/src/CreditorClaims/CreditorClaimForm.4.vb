@@ -839,14 +839,14 @@ Partial Public Class CreditorClaimForm
                 DBCommon.StringDBValue(
                     claimRow,
                     "number_line",
-                    DBCommon.DBTypeEnum.StringType
+                    DBCommon.DBTypeEnum.String
                 )
         Else
             mtbDateIn.Text =
                 DBCommon.StringDBValue(
                     claimRow,
                     "date_in",
-                    DBCommon.DBTypeEnum.DateType
+                    DBCommon.DBTypeEnum.Date
                 )
             txtNumberLineNext.Clear()
         End If

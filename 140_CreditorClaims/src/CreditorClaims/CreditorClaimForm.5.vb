@@ -442,7 +442,7 @@ Namespace CreditorClaims
                         If Not String.IsNullOrEmpty(_changeMark.ДатаВнесенияИзменений) Then
                             DBCommon.SetDbValue(cloneRow, "save_changed_date", _changeMark.ДатаВнесенияИзменений, DBCommon.DBTypeEnum.DateTime)
                         End If
-                        DBCommon.SetDbValue(cloneRow, "note", _changeMark.ОтметкаОбИзмененииТребования, DBCommon.DBTypeEnum.Text)
+                        DBCommon.SetDbValue(cloneRow, "note", _changeMark.ОтметкаОбИзмененииТребования, DBCommon.DBTypeEnum.String)
                         cloneRow.is_archive = True
                         CreditorClaimBO.UpdateForCoOwners(cloneRow, originalItem.CreditorClaim(0), False, cloneItem, Nothing, True)
                     Next

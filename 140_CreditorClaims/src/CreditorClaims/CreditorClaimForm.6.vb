@@ -40,7 +40,7 @@ Namespace CreditorClaims
             ' An empty or invalid date clears the stored value; it does not keep the old one.
             If OBVEVO.Common.Validation.ValidationContext.DateIsValid(Me.mtbClaimDate, False) Then
 
-                DBCommon.SetDbValue(claimRow, "claim_date", Me.mtbClaimDate.Text, DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(claimRow, "claim_date", Me.mtbClaimDate.Text, DBCommon.DBTypeEnum.Date)
 
             Else
 
@@ -50,7 +50,7 @@ Namespace CreditorClaims
 
             If OBVEVO.Common.Validation.ValidationContext.DateIsValid(Me.mtbReceiptDate, False) Then
 
-                DBCommon.SetDbValue(claimRow, "receipt_date", Me.mtbReceiptDate.Text, DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(claimRow, "receipt_date", Me.mtbReceiptDate.Text, DBCommon.DBTypeEnum.Date)
 
             Else
 
@@ -60,7 +60,7 @@ Namespace CreditorClaims
 
             If OBVEVO.Common.Validation.ValidationContext.DateIsValid(Me.mtbDateIn, False) Then
 
-                DBCommon.SetDbValue(claimRow, "date_in", Me.mtbDateIn.Text, DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(claimRow, "date_in", Me.mtbDateIn.Text, DBCommon.DBTypeEnum.Date)
 
             Else
 
@@ -71,9 +71,9 @@ Namespace CreditorClaims
             ' Whitespace is stripped from the rubles part before parsing, only on this path.
             Dim sumText As String = System.Text.RegularExpressions.Regex.Replace(Me.txtClaimSumRub.GetValue, "\s", "")
 
-            DBCommon.SetDbValue(claimRow, "claim_sum", ParseSum(sumText, Me.txtClaimSumKop.Text).ToString(), DBCommon.DBTypeEnum.dbDecimal)
+            DBCommon.SetDbValue(claimRow, "claim_sum", ParseSum(sumText, Me.txtClaimSumKop.Text).ToString(), DBCommon.DBTypeEnum.Decimal)
 
-            DBCommon.SetDbValue(claimRow, "reason", reasonText, DBCommon.DBTypeEnum.dbString)
+            DBCommon.SetDbValue(claimRow, "reason", reasonText, DBCommon.DBTypeEnum.String)
 
             claimRow.claim_is_note_vote = Me.chbClaimIsNotVote.Checked
 
@@ -81,21 +81,21 @@ Namespace CreditorClaims
             ' and an archived mark takes it from txtNumberLineNext.
             If claimRow.include Then
 
-                DBCommon.SetDbValue(claimRow, "claim_no", Me.txtClaimNo.Text, DBCommon.DBTypeEnum.dbLong)
+                DBCommon.SetDbValue(claimRow, "claim_no", Me.txtClaimNo.Text, DBCommon.DBTypeEnum.Long)
 
                 If _changeMark.ЯвляетсяАрхивной Then
 
-                    DBCommon.SetDbValue(claimRow, "number_line", Me.txtNumberLineNext.Text, DBCommon.DBTypeEnum.dbLong)
+                    DBCommon.SetDbValue(claimRow, "number_line", Me.txtNumberLineNext.Text, DBCommon.DBTypeEnum.Long)
 
                 Else
 
-                    DBCommon.SetDbValue(claimRow, "number_line", Me.txtNumberLine.Text, DBCommon.DBTypeEnum.dbLong)
+                    DBCommon.SetDbValue(claimRow, "number_line", Me.txtNumberLine.Text, DBCommon.DBTypeEnum.Long)
 
                 End If
 
             Else
 
-                DBCommon.SetDbValue(claimRow, "claim_no", Me.txtClaimNo.Text, DBCommon.DBTypeEnum.dbLong)
+                DBCommon.SetDbValue(claimRow, "claim_no", Me.txtClaimNo.Text, DBCommon.DBTypeEnum.Long)
 
                 claimRow.Setnumber_lineNull()
 
@@ -107,13 +107,13 @@ Namespace CreditorClaims
                 claimRow.SetcommitmentNull()
                 ' The rate is stored as a fraction rounded to 4 places: "7.25%" becomes 7.25 / 100
                 ' = 0.0725. CDec parses with the current culture's decimal separator.
-                DBCommon.SetDbValue(claimRow, "perc_rate", CStr(Math.Round(CDec(Me.txtPercRate.Text.Replace("%", "")) / 100, 4)), DBCommon.DBTypeEnum.dbDouble)
+                DBCommon.SetDbValue(claimRow, "perc_rate", CStr(Math.Round(CDec(Me.txtPercRate.Text.Replace("%", "")) / 100, 4)), DBCommon.DBTypeEnum.Double)
 
-                DBCommon.SetDbValue(claimRow, "perc_period", Me.txtPercPeriod.Text, DBCommon.DBTypeEnum.dbString)
+                DBCommon.SetDbValue(claimRow, "perc_period", Me.txtPercPeriod.Text, DBCommon.DBTypeEnum.String)
 
             Else
 
-                DBCommon.SetDbValue(claimRow, "commitment", Me._commitmentControl.ComboBox.Text, DBCommon.DBTypeEnum.dbString)
+                DBCommon.SetDbValue(claimRow, "commitment", Me._commitmentControl.ComboBox.Text, DBCommon.DBTypeEnum.String)
 
                 'ОБнуляем процент и период если родился тип "Основное С %"
                 Dim commitment As SelectCommitment = CType(Me._commitmentControl.ComboBox.SelectedItem, SelectCommitment)
@@ -123,7 +123,7 @@ Namespace CreditorClaims
                 ' unchanged.
                 If _commitmentEnabled AndAlso Not _commitmentLocked AndAlso Not IsNothing(commitment) AndAlso Not commitment.CommitmentID = Guid.Empty Then
 
-                    DBCommon.SetDbValue(claimRow, "commitment_id", OBVEVO.Common.Util.FormatGuid(commitment.CommitmentID), DBCommon.DBTypeEnum.dbGuid)
+                    DBCommon.SetDbValue(claimRow, "commitment_id", OBVEVO.Common.Util.FormatGuid(commitment.CommitmentID), DBCommon.DBTypeEnum.Guid)
 
                 End If
 
@@ -132,7 +132,7 @@ Namespace CreditorClaims
 
             End If
 
-            DBCommon.SetDbValue(claimRow, "claim", BuildDocumentText(), DBCommon.DBTypeEnum.dbString)
+            DBCommon.SetDbValue(claimRow, "claim", BuildDocumentText(), DBCommon.DBTypeEnum.String)
 
             ' AndAlso binds tighter than OrElse, so this reads as A OrElse (B AndAlso C). The
             ' change date is kept for an archived root row (no root_id, or root_id equal to
@@ -140,7 +140,7 @@ Namespace CreditorClaims
             ' non-root copy or has status 1. In every other case it is cleared.
             If (_changeMark.ЯвляетсяАрхивной AndAlso (claimRow.Isroot_idNull OrElse claimRow.root_id = claimRow.claim_id)) OrElse OBVEVO.Common.CS.ValidationContext.DateIsValid(_changeMark.ДатаВнесенияИзменений, False) AndAlso ((Not claimRow.Isroot_idNull AndAlso claimRow.root_id <> claimRow.claim_id) OrElse (Not claimRow.IsstatusNull AndAlso claimRow.status = 1)) Then
 
-                DBCommon.SetDbValue(claimRow, "save_changed_date", _changeMark.ДатаВнесенияИзменений, DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(claimRow, "save_changed_date", _changeMark.ДатаВнесенияИзменений, DBCommon.DBTypeEnum.Date)
 
             Else
 
@@ -148,9 +148,9 @@ Namespace CreditorClaims
 
             End If
 
-            DBCommon.SetDbValue(claimRow, "note", _changeMark.ОтметкаОбИзмененииТребования, DBCommon.DBTypeEnum.dbString)
+            DBCommon.SetDbValue(claimRow, "note", _changeMark.ОтметкаОбИзмененииТребования, DBCommon.DBTypeEnum.String)
 
-            DBCommon.SetDbValue(claimRow, "comment", Me.txtComment.Text, DBCommon.DBTypeEnum.dbString)
+            DBCommon.SetDbValue(claimRow, "comment", Me.txtComment.Text, DBCommon.DBTypeEnum.String)
 
             ' Going through text drops fractions of a second from the stored time.
             If IsNew OrElse IsSaveRequested OrElse setAddedDate Then
@@ -165,7 +165,7 @@ Namespace CreditorClaims
 
                 If OBVEVO.Common.Validation.ValidationContext.DateIsValid(_exclusion.ДатаИсключения, False) Then
 
-                    DBCommon.SetDbValue(claimRow, "exclude_date", _exclusion.ДатаИсключения, DBCommon.DBTypeEnum.dbDate)
+                    DBCommon.SetDbValue(claimRow, "exclude_date", _exclusion.ДатаИсключения, DBCommon.DBTypeEnum.Date)
 
                 Else
 
@@ -173,7 +173,7 @@ Namespace CreditorClaims
 
                 End If
 
-                DBCommon.SetDbValue(claimRow, "exclude_reason", _exclusion.ОснованиеИсключения, DBCommon.DBTypeEnum.dbString)
+                DBCommon.SetDbValue(claimRow, "exclude_reason", _exclusion.ОснованиеИсключения, DBCommon.DBTypeEnum.String)
 
             Else
 
@@ -606,7 +606,7 @@ Namespace CreditorClaims
                         registryRow.number_line = CreditorRegistryBO.GetNextNumberLine(ClaimId2, FormMode, Part, Guid.Empty, Nothing)
 
                         'задаем дату включения
-                        DBCommon.SetDbValue(registryRow, "date_in", Me.mtbDateIn.Text, DBCommon.DBTypeEnum.dbDate)
+                        DBCommon.SetDbValue(registryRow, "date_in", Me.mtbDateIn.Text, DBCommon.DBTypeEnum.Date)
 
                     End If
 
@@ -650,11 +650,11 @@ Namespace CreditorClaims
                         ' keeps the earliest inclusion date. For example, with 10.03 stored, a
                         ' form date of 01.03 replaces it, while 20.03 leaves it as is.
                         If registryRow.Isdate_inNull Then
-                            DBCommon.SetDbValue(registryRow, "date_in", Me.mtbDateIn.Text, DBCommon.DBTypeEnum.dbDate)
+                            DBCommon.SetDbValue(registryRow, "date_in", Me.mtbDateIn.Text, DBCommon.DBTypeEnum.Date)
 
                         ElseIf OBVEVO.Common.Util.ParseDate(Me.mtbDateIn.Text, OBVEVO.Common.Util.DateFormat.DayMonthYear) < registryRow.date_in Then
 
-                            DBCommon.SetDbValue(registryRow, "date_in", Me.mtbDateIn.Text, DBCommon.DBTypeEnum.dbDate)
+                            DBCommon.SetDbValue(registryRow, "date_in", Me.mtbDateIn.Text, DBCommon.DBTypeEnum.Date)
 
                         End If
 

@@ -173,8 +173,8 @@ Namespace CreditorClaims
             _isExcluded = Not creditorClaimRow.Isexclude_dateNull
             ' _reviewComment receives the exclusion date as text, and _objectionText the exclusion
             ' reason.
-            _reviewComment = DBCommon.StringDBValue(creditorClaimRow, "exclude_date", DBCommon.DBTypeEnum.dbDate)
-            _objectionText = DBCommon.StringDBValue(creditorClaimRow, "exclude_reason", DBCommon.DBTypeEnum.dbString)
+            _reviewComment = DBCommon.StringDBValue(creditorClaimRow, "exclude_date", DBCommon.DBTypeEnum.Date)
+            _objectionText = DBCommon.StringDBValue(creditorClaimRow, "exclude_reason", DBCommon.DBTypeEnum.String)
         End Sub
 
         Private Sub LoadPreviousGroupExclusion(ByVal dificationId As Guid)
@@ -188,8 +188,8 @@ Namespace CreditorClaims
                 _finalClaimDate = creditorClaimRow.date_in
             End If
             _isExcluded = Not creditorClaimRow.Isexclude_dateNull
-            _reviewComment = DBCommon.StringDBValue(creditorClaimRow, "exclude_date", DBCommon.DBTypeEnum.dbDate)
-            _objectionText = DBCommon.StringDBValue(creditorClaimRow, "exclude_reason", DBCommon.DBTypeEnum.dbString)
+            _reviewComment = DBCommon.StringDBValue(creditorClaimRow, "exclude_date", DBCommon.DBTypeEnum.Date)
+            _objectionText = DBCommon.StringDBValue(creditorClaimRow, "exclude_reason", DBCommon.DBTypeEnum.String)
         End Sub
 
         Private Function ShouldShowPercentCalc() As Boolean
@@ -357,20 +357,20 @@ Namespace CreditorClaims
                     linkCreditor.Tag = claimDataTable(0)._contact_id
                 End If
                 'номер дела
-                txtClaimNo.Text = DBCommon.StringDBValue(claimRow, "claim_no", DBCommon.DBTypeEnum.dbLong)
-                txtCreditor_no.Text = DBCommon.StringDBValue(claimDataTable(0), "_creditor_no", DBCommon.DBTypeEnum.dbString)
+                txtClaimNo.Text = DBCommon.StringDBValue(claimRow, "claim_no", DBCommon.DBTypeEnum.Long)
+                txtCreditor_no.Text = DBCommon.StringDBValue(claimDataTable(0), "_creditor_no", DBCommon.DBTypeEnum.String)
                 'номер в списке требований
                 If Not claimDataTable(0).Isnumber_lineNull Then txtNumberLine.Text = claimDataTable(0).number_line.ToString()
-                mtbDateIn.Text = DBCommon.StringDBValue(claimRow, "date_in", DBCommon.DBTypeEnum.dbDate)
-                mtbClaimDate.Text = DBCommon.StringDBValue(claimRow, "claim_date", DBCommon.DBTypeEnum.dbDate)
-                mtbReceiptDate.Text = DBCommon.StringDBValue(claimRow, "receipt_date", DBCommon.DBTypeEnum.dbDate)
+                mtbDateIn.Text = DBCommon.StringDBValue(claimRow, "date_in", DBCommon.DBTypeEnum.Date)
+                mtbClaimDate.Text = DBCommon.StringDBValue(claimRow, "claim_date", DBCommon.DBTypeEnum.Date)
+                mtbReceiptDate.Text = DBCommon.StringDBValue(claimRow, "receipt_date", DBCommon.DBTypeEnum.Date)
                 cbInclude.Checked = DBCommon.BoolDBValue(claimRow, "include")
             End If
             SplitSumToRublesAndKopecks(Convert.ToDouble(claimDataTable(0).claim_sum), txtClaimSumRub.Text, txtClaimSumKop.Text)
             ' IIf evaluates both branches, so the stored reason and claim text are read even for a
             ' new claim. Only the chosen value is parsed.
-            SplitReasonAndDate(IIf(IsNew, _documentNumber, DBCommon.StringDBValue(claimRow, "reason", DBCommon.DBTypeEnum.dbString)).ToString())
-            ParseClaimDocument(IIf(IsNew, _creditorOgrn, DBCommon.StringDBValue(claimRow, "claim", DBCommon.DBTypeEnum.dbString)).ToString())
+            SplitReasonAndDate(IIf(IsNew, _documentNumber, DBCommon.StringDBValue(claimRow, "reason", DBCommon.DBTypeEnum.String)).ToString())
+            ParseClaimDocument(IIf(IsNew, _creditorOgrn, DBCommon.StringDBValue(claimRow, "claim", DBCommon.DBTypeEnum.String)).ToString())
             ' Runs after ParseClaimDocument, so for a new claim with no preset text in modes 3 and
             ' 10 this default replaces the parsed type.
             If IsNew AndAlso String.IsNullOrEmpty(_creditorOgrn) Then
@@ -379,8 +379,8 @@ Namespace CreditorClaims
                 End If
             End If
             'отметка о изменениях
-            _changeMark.ДатаВнесенияИзменений = DBCommon.StringDBValue(claimRow, "save_changed_date", DBCommon.DBTypeEnum.dbString)
-            _changeMark.ОтметкаОбИзмененииТребования = DBCommon.StringDBValue(claimRow, "note", DBCommon.DBTypeEnum.dbString)
+            _changeMark.ДатаВнесенияИзменений = DBCommon.StringDBValue(claimRow, "save_changed_date", DBCommon.DBTypeEnum.String)
+            _changeMark.ОтметкаОбИзмененииТребования = DBCommon.StringDBValue(claimRow, "note", DBCommon.DBTypeEnum.String)
             _changeMark.СледующийНомерВРеестре = CreditorClaimBO.GetNextNumberLine(ClaimId2, FormMode, Part, Guid.Empty, Nothing).ToString
             'отображение текста из метки об изменениях
             UpdateChangesText(Not String.IsNullOrEmpty(_changeMark.ОтметкаОбИзмененииТребования))
@@ -411,13 +411,13 @@ Namespace CreditorClaims
                         End Select
                     End If
                 Else
-                    strCommitment = DBCommon.StringDBValue(claimRow, "commitment", DBCommon.DBTypeEnum.dbString)
+                    strCommitment = DBCommon.StringDBValue(claimRow, "commitment", DBCommon.DBTypeEnum.String)
                 End If
                 _commitmentControl.Init(New String() {"commitment_name", "non_voting", "commitment_id"},
                     New CommitmentTypesList(_commitmentEnabled), _commitmentEnabled)
                 _commitmentControl.SetText(strCommitment)
             End If
-            txtComment.Text = DBCommon.StringDBValue(claimRow, "comment", DBCommon.DBTypeEnum.dbString)
+            txtComment.Text = DBCommon.StringDBValue(claimRow, "comment", DBCommon.DBTypeEnum.String)
             'комментарий автоматически проставляемый при изменении данных
             If Not String.IsNullOrEmpty(_contactEmail) Then
                 txtComment.Text = _contactEmail
@@ -443,8 +443,8 @@ Namespace CreditorClaims
             Else
                 _exclusion.ТребованиеИсключено = Not claimDataTable(0).Isexclude_dateNull
                 If _exclusion.ТребованиеИсключено Then
-                    _exclusion.ДатаИсключения = DBCommon.StringDBValue(claimRow, "exclude_date", DBCommon.DBTypeEnum.dbDate)
-                    _exclusion.ОснованиеИсключения = DBCommon.StringDBValue(claimRow, "exclude_reason", DBCommon.DBTypeEnum.dbString)
+                    _exclusion.ДатаИсключения = DBCommon.StringDBValue(claimRow, "exclude_date", DBCommon.DBTypeEnum.Date)
+                    _exclusion.ОснованиеИсключения = DBCommon.StringDBValue(claimRow, "exclude_reason", DBCommon.DBTypeEnum.String)
                 End If
                 UpdateExclusionText()
                 RefreshLinkStates()

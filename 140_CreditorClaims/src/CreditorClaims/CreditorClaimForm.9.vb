@@ -443,15 +443,15 @@ Partial Public Class CreditorClaimForm
                 With ts
 
                     ' Width 0 hides the key column and keeps it out of the sort menu.
-                    GridHelper2.AddTextColumn(ts, "hist_id", "pawn_id", 0, DBTypeEnum.GuidType)
+                    GridHelper2.AddTextColumn(ts, "hist_id", "pawn_id", 0, DBTypeEnum.Guid)
 
                     ' Widths are scaled by _charWidthScale. For example, 40 at a scale of 1.25
                     ' gives 50.
-                    AddHandler GridHelper2.AddTextColumn(ts, "№", "number_line", CInt(40 * _charWidthScale), DBTypeEnum.IntegerType).SetCellFormat, AddressOf ShadePawnRow
-                    AddHandler GridHelper2.AddTextColumn(ts, "Дата внесения", "date_in", CInt(100 * _charWidthScale), DBTypeEnum.DateType).SetCellFormat, AddressOf ShadePawnRow
-                    AddHandler GridHelper2.AddTextColumn(ts, "Реквизиты договора залога", "contract", CInt(285 * _charWidthScale), DBTypeEnum.StringType).SetCellFormat, AddressOf ShadePawnRow
-                    AddHandler GridHelper2.AddTextColumn(ts, "Размер залога", "pawn_sum", CInt(120 * _charWidthScale), DBTypeEnum.DecimalType).SetCellFormat, AddressOf ShadePawnRow
-                    With GridHelper2.AddTextColumn(ts, "Отношение", "_percent", CInt(80 * _charWidthScale), DBTypeEnum.DecimalType)
+                    AddHandler GridHelper2.AddTextColumn(ts, "№", "number_line", CInt(40 * _charWidthScale), DBTypeEnum.Integer).SetCellFormat, AddressOf ShadePawnRow
+                    AddHandler GridHelper2.AddTextColumn(ts, "Дата внесения", "date_in", CInt(100 * _charWidthScale), DBTypeEnum.Date).SetCellFormat, AddressOf ShadePawnRow
+                    AddHandler GridHelper2.AddTextColumn(ts, "Реквизиты договора залога", "contract", CInt(285 * _charWidthScale), DBTypeEnum.String).SetCellFormat, AddressOf ShadePawnRow
+                    AddHandler GridHelper2.AddTextColumn(ts, "Размер залога", "pawn_sum", CInt(120 * _charWidthScale), DBTypeEnum.Decimal).SetCellFormat, AddressOf ShadePawnRow
+                    With GridHelper2.AddTextColumn(ts, "Отношение", "_percent", CInt(80 * _charWidthScale), DBTypeEnum.Decimal)
                         ' The percent format multiplies by 100, so a stored 0.125 shows as 12.50%.
                         .Format = "0.00%"
                         AddHandler .SetCellFormat, AddressOf ShadePawnRow

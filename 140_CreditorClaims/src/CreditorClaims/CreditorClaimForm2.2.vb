@@ -254,7 +254,7 @@ Partial Public Class CreditorClaimForm2
             ' The new current record gets the next free line number. The line of the record being
             ' archived is shown read-only.
             txtNumberLineNext.Text = CreditorClaimBO.GetNextNumberLine(_managerProcedureId, _registryType, _excludeStatus, GetBuildingId(), Nothing).ToString()
-            txtNumberLine.Text = DBCommon.StringDBValue(claim, "number_line", DBCommon.DBTypeEnum.Numeric)
+            txtNumberLine.Text = DBCommon.StringDBValue(claim, "number_line", DBCommon.DBTypeEnum.Decimal)
             Return
         End If
         ' Unchecking restores the stored entry date.
@@ -513,7 +513,7 @@ Partial Public Class CreditorClaimForm2
                     Dim originalArchiveData As New CreditorRegistryDS()
                     originalArchiveData.CreditorClaim.ImportRow(otherClaim)
                     EnsureCreditorRegistry(archiveClaim, otherClaim._contact_id, buildingId, archiveData)
-                    DBCommon.SetDbValue(archiveClaim, "note", txtNote.Text, DBCommon.DBTypeEnum.Text)
+                    DBCommon.SetDbValue(archiveClaim, "note", txtNote.Text, DBCommon.DBTypeEnum.String)
                     archiveClaim.is_archive = True
                     CreditorClaimBO.UpdateForCoOwners(archiveClaim, originalArchiveData.CreditorClaim(0), False, archiveData, Nothing, True)
                 Next

@@ -232,12 +232,12 @@ Partial Public Class CreditorClaimForm2
         claimRow.include = Me.cbInclude.Checked
 
         DBCommon.SetDbValue(claimRow, "date_in", Me.txtDateIn.Text, DBCommon.DBTypeEnum.Date)
-        DBCommon.SetDbValue(claimRow, "reason", reason, DBCommon.DBTypeEnum.Text)
-        DBCommon.SetDbValue(claimRow, "building_sum", DirectCast(Me.txtBuildingSum, TextBox).Text, DBCommon.DBTypeEnum.Money)
-        DBCommon.SetDbValue(claimRow, "building_rest", DirectCast(Me.txtBuildingRest, TextBox).Text, DBCommon.DBTypeEnum.Money)
-        DBCommon.SetDbValue(claimRow, "building_info", lnkPremiseProps.PremiseFormInfo.Formulation, DBCommon.DBTypeEnum.Text)
+        DBCommon.SetDbValue(claimRow, "reason", reason, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(claimRow, "building_sum", DirectCast(Me.txtBuildingSum, TextBox).Text, DBCommon.DBTypeEnum.Currency)
+        DBCommon.SetDbValue(claimRow, "building_rest", DirectCast(Me.txtBuildingRest, TextBox).Text, DBCommon.DBTypeEnum.Currency)
+        DBCommon.SetDbValue(claimRow, "building_info", lnkPremiseProps.PremiseFormInfo.Formulation, DBCommon.DBTypeEnum.String)
 
-        DBCommon.SetDbValue(claimRow, "building_premise_info", Newtonsoft.Json.JsonConvert.SerializeObject(OBVEVO.Data.CS.BuildingDeveloper.Premise.PremiseFormInfoHelper.GetOnlyPremiseInfo(lnkPremiseProps.PremiseFormInfo)), DBCommon.DBTypeEnum.Text)
+        DBCommon.SetDbValue(claimRow, "building_premise_info", Newtonsoft.Json.JsonConvert.SerializeObject(OBVEVO.Data.CS.BuildingDeveloper.Premise.PremiseFormInfoHelper.GetOnlyPremiseInfo(lnkPremiseProps.PremiseFormInfo)), DBCommon.DBTypeEnum.String)
 
         ' With archive creation ticked, the next line number is stored instead of the current one.
         ' A claim that is not included has no line number.
@@ -255,9 +255,9 @@ Partial Public Class CreditorClaimForm2
         claimRow.Setperc_rateNull()
         claimRow.Setperc_periodNull()
 
-        DBCommon.SetDbValue(claimRow, "claim", Me.txtClaim.Text, DBCommon.DBTypeEnum.Text)
-        DBCommon.SetDbValue(claimRow, "note", Me.txtNote.Text, DBCommon.DBTypeEnum.Text)
-        DBCommon.SetDbValue(claimRow, "comment", Me.txtComment.Text, DBCommon.DBTypeEnum.Text)
+        DBCommon.SetDbValue(claimRow, "claim", Me.txtClaim.Text, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(claimRow, "note", Me.txtNote.Text, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(claimRow, "comment", Me.txtComment.Text, DBCommon.DBTypeEnum.String)
 
         ' The added timestamp is set only for a new claim or a new revision, as local time turned
         ' into a string.
@@ -269,7 +269,7 @@ Partial Public Class CreditorClaimForm2
         ' any other revision it is cleared even when the box is ticked.
         If Me.cbExclude.Checked AndAlso (claimRow.Isroot_idNull OrElse claimRow.root_id = claimRow.claim_id) Then
             DBCommon.SetDbValue(claimRow, "exclude_date", Me.txtExcludeDate.Text, DBCommon.DBTypeEnum.Date)
-            DBCommon.SetDbValue(claimRow, "exclude_reason", Me.txtExcludeReason.Text, DBCommon.DBTypeEnum.Text)
+            DBCommon.SetDbValue(claimRow, "exclude_reason", Me.txtExcludeReason.Text, DBCommon.DBTypeEnum.String)
         Else
             claimRow.Setexclude_dateNull()
             claimRow.Setexclude_reasonNull()

@@ -31,7 +31,7 @@ Partial Public Class CreditorClaimForm2
                 ' A line number is assigned only to included claims.
                 crRow.number_line = CreditorRegistryBO.GetNextNumberLine(_managerProcedureId, _queue, _excludeStatus, buildingId, Nothing)
             End If
-            DBCommon.SetDbValue(crRow, "date_in", txtDateIn.Text, DBCommon.DBTypeEnum.Dt)
+            DBCommon.SetDbValue(crRow, "date_in", txtDateIn.Text, DBCommon.DBTypeEnum.Date)
             crRow.contact_id = contactId
             crRow.queue = _queue
             crRow.part = _excludeStatus
@@ -224,8 +224,8 @@ Partial Public Class CreditorClaimForm2
         ' True when the source claim has an exclude date. The text fields hold that date and the
         ' exclude reason for PopulateFields.
         _isValidated = Not (crRow.Isexclude_dateNull())
-        _claimNoText2 = DBCommon.StringDBValue(crRow, "exclude_date", DBCommon.DBTypeEnum.Dt)
-        _claimProcedureText = DBCommon.StringDBValue(crRow, "exclude_reason", DBCommon.DBTypeEnum.Str)
+        _claimNoText2 = DBCommon.StringDBValue(crRow, "exclude_date", DBCommon.DBTypeEnum.Date)
+        _claimProcedureText = DBCommon.StringDBValue(crRow, "exclude_reason", DBCommon.DBTypeEnum.String)
 
     End Sub
 
@@ -241,8 +241,8 @@ Partial Public Class CreditorClaimForm2
         End If
 
         _isValidated = Not (crr.Isexclude_dateNull())
-        _claimNoText2 = DBCommon.StringDBValue(crr, "exclude_date", DBCommon.DBTypeEnum.Dt)
-        _claimProcedureText = DBCommon.StringDBValue(crr, "exclude_reason", DBCommon.DBTypeEnum.Str)
+        _claimNoText2 = DBCommon.StringDBValue(crr, "exclude_date", DBCommon.DBTypeEnum.Date)
+        _claimProcedureText = DBCommon.StringDBValue(crr, "exclude_reason", DBCommon.DBTypeEnum.String)
     End Sub
 
     Private Sub PopulateFields()
@@ -305,7 +305,7 @@ Partial Public Class CreditorClaimForm2
                         lnkPremiseProps.PremiseFormInfo = JsonConvert.DeserializeObject(Of PremiseFormInfo)(crRow.building_premise_info)
                     End If
 
-                    lnkPremiseProps.PremiseFormInfo.Formulation = DBCommon.StringDBValue(crRow, "building_info", DBCommon.DBTypeEnum.Str)
+                    lnkPremiseProps.PremiseFormInfo.Formulation = DBCommon.StringDBValue(crRow, "building_info", DBCommon.DBTypeEnum.String)
                 End If
                 UpdateClaimNo()
                 UpdateNumberLine()
@@ -327,8 +327,8 @@ Partial Public Class CreditorClaimForm2
             Else
                 linkCreditor.txtText.Text = .Item(0)._name
                 linkCreditor.Tag = .Item(0)._contact_id
-                txtClaimNo.Text = DBCommon.StringDBValue(crRow, "claim_no", DBCommon.DBTypeEnum.Num)
-                txtCreditor_no.Text = DBCommon.StringDBValue(.Item(0), "_creditor_no", DBCommon.DBTypeEnum.Str)
+                txtClaimNo.Text = DBCommon.StringDBValue(crRow, "claim_no", DBCommon.DBTypeEnum.Number)
+                txtCreditor_no.Text = DBCommon.StringDBValue(.Item(0), "_creditor_no", DBCommon.DBTypeEnum.String)
 
                 If Not .Item(0).Isnumber_lineNull() Then
                     txtNumberLine.Text = .Item(0).number_line.ToString
@@ -346,14 +346,14 @@ Partial Public Class CreditorClaimForm2
                 If (Not crRow.Isbuilding_premise_infoNull() AndAlso Not String.IsNullOrEmpty(crRow.building_premise_info)) Then
                     lnkPremiseProps.PremiseFormInfo = JsonConvert.DeserializeObject(Of PremiseFormInfo)(crRow.building_premise_info)
                 End If
-                lnkPremiseProps.PremiseFormInfo.Formulation = DBCommon.StringDBValue(crRow, "building_info", DBCommon.DBTypeEnum.Str)
+                lnkPremiseProps.PremiseFormInfo.Formulation = DBCommon.StringDBValue(crRow, "building_info", DBCommon.DBTypeEnum.String)
 
             End If
             cbInclude.Checked = DBCommon.BoolDBValue(crRow, "include")
-            txtDateIn.Text = DBCommon.StringDBValue(crRow, "date_in", DBCommon.DBTypeEnum.Dt)
+            txtDateIn.Text = DBCommon.StringDBValue(crRow, "date_in", DBCommon.DBTypeEnum.Date)
             _dateInText2 = linkBuilding.ComboBox.Text
 
-            strIncludeReason = DBCommon.StringDBValue(crRow, "reason", DBCommon.DBTypeEnum.Str)
+            strIncludeReason = DBCommon.StringDBValue(crRow, "reason", DBCommon.DBTypeEnum.String)
             If Not String.IsNullOrEmpty(strIncludeReason) Then strIncludeReason = NormalizeCourtName(strIncludeReason)
 
             ' This reverses the suffix added in CreateClaimRow. For example, "Решение суда от
@@ -369,9 +369,9 @@ Partial Public Class CreditorClaimForm2
                 cbReason.Text = strIncludeReason
             End If
 
-            txtClaim.Text = DBCommon.StringDBValue(crRow, "claim", DBCommon.DBTypeEnum.Str)
-            txtNote.Text = DBCommon.StringDBValue(crRow, "note", DBCommon.DBTypeEnum.Str)
-            txtComment.Text = DBCommon.StringDBValue(crRow, "comment", DBCommon.DBTypeEnum.Str)
+            txtClaim.Text = DBCommon.StringDBValue(crRow, "claim", DBCommon.DBTypeEnum.String)
+            txtNote.Text = DBCommon.StringDBValue(crRow, "note", DBCommon.DBTypeEnum.String)
+            txtComment.Text = DBCommon.StringDBValue(crRow, "comment", DBCommon.DBTypeEnum.String)
             cbInclude.Enabled = IsNew OrElse (crRow.claim_id = crRow.root_id AndAlso Not crRow.is_archive)
             cbExclude.Enabled = cbInclude.Enabled
             txtExcludeDate.Enabled = cbInclude.Enabled
@@ -387,8 +387,8 @@ Partial Public Class CreditorClaimForm2
 
                 cbExclude.Checked = Not .Item(0).Isexclude_dateNull
                 If cbExclude.Checked Then
-                    txtExcludeDate.Text = DBCommon.StringDBValue(crRow, "exclude_date", DBCommon.DBTypeEnum.Dt)
-                    txtExcludeReason.Text = DBCommon.StringDBValue(crRow, "exclude_reason", DBCommon.DBTypeEnum.Str)
+                    txtExcludeDate.Text = DBCommon.StringDBValue(crRow, "exclude_date", DBCommon.DBTypeEnum.Date)
+                    txtExcludeReason.Text = DBCommon.StringDBValue(crRow, "exclude_reason", DBCommon.DBTypeEnum.String)
                 End If
             End If
 

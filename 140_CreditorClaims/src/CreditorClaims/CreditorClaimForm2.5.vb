@@ -32,12 +32,12 @@ Partial Public Class CreditorClaimForm2 : Inherits System.Windows.Forms.Form
             GridHelper2.AddTextColumn(tableStyle, "hist_id", "hist_id", 0, OBVEVO.Data.DBCommon.DBTypeEnum.Guid)
             ' Every visible column hooks ShadeRevisedRows so that the whole row is grayed, not one
             ' cell.
-            AddHandler GridHelper2.AddTextColumn(tableStyle, "№", "number_line", 40, OBVEVO.Data.DBCommon.DBTypeEnum.Int).SetCellFormat, AddressOf Me.ShadeRevisedRows
+            AddHandler GridHelper2.AddTextColumn(tableStyle, "№", "number_line", 40, OBVEVO.Data.DBCommon.DBTypeEnum.Integer).SetCellFormat, AddressOf Me.ShadeRevisedRows
             Dim dateWidth As Integer = 90
-            AddHandler GridHelper2.AddTextColumn(tableStyle, "Дата внесения", "date_in", dateWidth, OBVEVO.Data.DBCommon.DBTypeEnum.Date_).SetCellFormat, AddressOf Me.ShadeRevisedRows
-            AddHandler GridHelper2.AddTextColumn(tableStyle, "Дата погашения", "date_paid", dateWidth, OBVEVO.Data.DBCommon.DBTypeEnum.Date_).SetCellFormat, AddressOf Me.ShadeRevisedRows
-            AddHandler GridHelper2.AddTextColumn(tableStyle, "Информация о погашении", "comment", 220, OBVEVO.Data.DBCommon.DBTypeEnum.Text).SetCellFormat, AddressOf Me.ShadeRevisedRows
-            AddHandler GridHelper2.AddTextColumn(tableStyle, "Основание изменения", "note", 180, OBVEVO.Data.DBCommon.DBTypeEnum.Text).SetCellFormat, AddressOf Me.ShadeRevisedRows
+            AddHandler GridHelper2.AddTextColumn(tableStyle, "Дата внесения", "date_in", dateWidth, OBVEVO.Data.DBCommon.DBTypeEnum.Date).SetCellFormat, AddressOf Me.ShadeRevisedRows
+            AddHandler GridHelper2.AddTextColumn(tableStyle, "Дата погашения", "date_paid", dateWidth, OBVEVO.Data.DBCommon.DBTypeEnum.Date).SetCellFormat, AddressOf Me.ShadeRevisedRows
+            AddHandler GridHelper2.AddTextColumn(tableStyle, "Информация о погашении", "comment", 220, OBVEVO.Data.DBCommon.DBTypeEnum.String).SetCellFormat, AddressOf Me.ShadeRevisedRows
+            AddHandler GridHelper2.AddTextColumn(tableStyle, "Основание изменения", "note", 180, OBVEVO.Data.DBCommon.DBTypeEnum.String).SetCellFormat, AddressOf Me.ShadeRevisedRows
         End With
     End Sub
 

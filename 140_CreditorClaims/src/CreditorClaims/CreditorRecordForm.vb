@@ -115,7 +115,7 @@ Public Class CreditorRecordForm
             ' Drops any edit to the current number while a change record is saved.
             txtNumberLine.Text = m_NumberLineBuilding.ToString()
         Else
-            txtDateIn.Text = DBCommon.StringDBValue(dr, "date_in", DBCommon.DBTypeEnum.date_type)
+            txtDateIn.Text = DBCommon.StringDBValue(dr, "date_in", DBCommon.DBTypeEnum.Date)
             txtNumberLineNext.Clear()
         End If
     End Sub
@@ -216,21 +216,21 @@ Public Class CreditorRecordForm
             ' Visible only while chkCreateArch is checked, so a change record is saved under the
             ' new number.
             If txtNumberLineNext.Visible Then
-                DBCommon.SetDbValue(creditorRow, "number_line", txtNumberLineNext.Text, DBCommon.DBTypeEnum.int_type)
+                DBCommon.SetDbValue(creditorRow, "number_line", txtNumberLineNext.Text, DBCommon.DBTypeEnum.Integer)
             Else
-                DBCommon.SetDbValue(creditorRow, "number_line", txtNumberLine.Text, DBCommon.DBTypeEnum.int_type)
+                DBCommon.SetDbValue(creditorRow, "number_line", txtNumberLine.Text, DBCommon.DBTypeEnum.Integer)
             End If
 
-            DBCommon.SetDbValue(creditorRow, "creditor_no", txtCreditorNo.Text, DBCommon.DBTypeEnum.int_type)
-            DBCommon.SetDbValue(creditorRow, "date_in", If(txtDateIn.ValidateText IsNot Nothing, txtDateIn.Text, String.Empty), DBCommon.DBTypeEnum.date_type)
+            DBCommon.SetDbValue(creditorRow, "creditor_no", txtCreditorNo.Text, DBCommon.DBTypeEnum.Integer)
+            DBCommon.SetDbValue(creditorRow, "date_in", If(txtDateIn.ValidateText IsNot Nothing, txtDateIn.Text, String.Empty), DBCommon.DBTypeEnum.Date)
 
-            DBCommon.SetDbValue(creditorRow, "name", txtName.Text, DBCommon.DBTypeEnum.varchar_type)
-            DBCommon.SetDbValue(creditorRow, "requisites", txtRequisites.Text, DBCommon.DBTypeEnum.varchar_type)
-            DBCommon.SetDbValue(creditorRow, "address", txtAddress.Text, DBCommon.DBTypeEnum.varchar_type)
-            DBCommon.SetDbValue(creditorRow, "address_post", txtAddressPost.Text, DBCommon.DBTypeEnum.varchar_type)
-            DBCommon.SetDbValue(creditorRow, "director", txtDirector.Text, DBCommon.DBTypeEnum.varchar_type)
-            DBCommon.SetDbValue(creditorRow, "account", txtAccount.Text, DBCommon.DBTypeEnum.varchar_type)
-            DBCommon.SetDbValue(creditorRow, "note", txtNote.Text, DBCommon.DBTypeEnum.varchar_type)
+            DBCommon.SetDbValue(creditorRow, "name", txtName.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(creditorRow, "requisites", txtRequisites.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(creditorRow, "address", txtAddress.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(creditorRow, "address_post", txtAddressPost.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(creditorRow, "director", txtDirector.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(creditorRow, "account", txtAccount.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(creditorRow, "note", txtNote.Text, DBCommon.DBTypeEnum.String)
 
             ' The edited row goes with an untouched copy of the same record from m_DSord, so both
             ' rows are needed.
@@ -380,10 +380,10 @@ Public Class CreditorRecordForm
             Dim ds As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(.Item(0).manproc_id)
             txtProcedure.Text = ds.ManagerProcedure(0).p_name
             txtDeptor.Text = ds.ManagerProcedure(0).d_name
-            txtCreditor.Text = DBCommon.StringDBValue(dr, "_name", DBCommon.DBTypeEnum.varchar_type)
+            txtCreditor.Text = DBCommon.StringDBValue(dr, "_name", DBCommon.DBTypeEnum.String)
             txtNumberLine.Text = m_NumberLineBuilding.ToString()
-            txtCreditorNo.Text = DBCommon.StringDBValue(dr, "creditor_no", DBCommon.DBTypeEnum.varchar_type)
-            txtDateIn.Text = DBCommon.StringDBValue(dr, "date_in", DBCommon.DBTypeEnum.date_type)
+            txtCreditorNo.Text = DBCommon.StringDBValue(dr, "creditor_no", DBCommon.DBTypeEnum.String)
+            txtDateIn.Text = DBCommon.StringDBValue(dr, "date_in", DBCommon.DBTypeEnum.Date)
 
             Dim creditorInfo As IList(Of String) = CreditorBO.GetCreditorInfo(dr)
             txtName.Text = creditorInfo(0)
@@ -392,7 +392,7 @@ Public Class CreditorRecordForm
             txtAddressPost.Text = creditorInfo(3)
             txtDirector.Text = creditorInfo(4)
             txtAccount.Text = creditorInfo(5)
-            txtNote.Text = DBCommon.StringDBValue(dr, "note", DBCommon.DBTypeEnum.varchar_type)
+            txtNote.Text = DBCommon.StringDBValue(dr, "note", DBCommon.DBTypeEnum.String)
 
             ' The same condition as m_ExistedArchive inverted. Only root records offer the archive
             ' box.
@@ -587,11 +587,11 @@ Public Class CreditorRecordForm
         Dim dts As DataGridTableStyle = GridHelper2.CreateTableStyle(ctlClaimGrid, m_DS.CreditorClaim.TableName)
         dts.GridColumnStyles.Clear()
         With m_DS.CreditorClaim
-            GridHelper2.AddTextColumn(dts, "claim_id", "claim_id", 0, DBCommon.DBTypeEnum.guid_type)
-            GridHelper2.AddTextColumn(dts, "№ по реестру", "claim_no", 100, DBCommon.DBTypeEnum.varchar_type)
-            GridHelper2.AddTextColumn(dts, "Дата внесения", "date_in", 100, DBCommon.DBTypeEnum.date_type)
-            GridHelper2.AddTextColumn(dts, "Уплачено", "building_sum", 160, DBCommon.DBTypeEnum.money_type)
-            GridHelper2.AddTextColumn(dts, "Неисполненные обязательства", "building_rest", 160, DBCommon.DBTypeEnum.money_type)
+            GridHelper2.AddTextColumn(dts, "claim_id", "claim_id", 0, DBCommon.DBTypeEnum.Guid)
+            GridHelper2.AddTextColumn(dts, "№ по реестру", "claim_no", 100, DBCommon.DBTypeEnum.String)
+            GridHelper2.AddTextColumn(dts, "Дата внесения", "date_in", 100, DBCommon.DBTypeEnum.Date)
+            GridHelper2.AddTextColumn(dts, "Уплачено", "building_sum", 160, DBCommon.DBTypeEnum.Currency)
+            GridHelper2.AddTextColumn(dts, "Неисполненные обязательства", "building_rest", 160, DBCommon.DBTypeEnum.Currency)
             GridHelper2.AddBoolColumn(dts, "Вкл", "include", 40, True, False)
             GridHelper2.AddBoolColumn(dts, "Погашено", "_is_hist", 40, True, False)
         End With

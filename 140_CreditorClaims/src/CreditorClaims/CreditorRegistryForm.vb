@@ -216,11 +216,11 @@ Public Class CreditorRegistryForm
             ' With an archive record, the next number is stored; otherwise txtNumberLine is
             ' stored.
             If txtNumberLineNext.Visible Then
-                OBVEVO.Data.DBCommon.SetDbValue(row, "number_line", txtNumberLineNext.Text, OBVEVO.Data.DBCommon.DBTypeEnum.Int)
+                OBVEVO.Data.DBCommon.SetDbValue(row, "number_line", txtNumberLineNext.Text, OBVEVO.Data.DBCommon.DBTypeEnum.Integer)
             Else
-                OBVEVO.Data.DBCommon.SetDbValue(row, "number_line", txtNumberLine.Text, OBVEVO.Data.DBCommon.DBTypeEnum.Int)
+                OBVEVO.Data.DBCommon.SetDbValue(row, "number_line", txtNumberLine.Text, OBVEVO.Data.DBCommon.DBTypeEnum.Integer)
             End If
-            OBVEVO.Data.DBCommon.SetDbValue(row, "creditor_no", txtCreditorNo.Text, OBVEVO.Data.DBCommon.DBTypeEnum.Int)
+            OBVEVO.Data.DBCommon.SetDbValue(row, "creditor_no", txtCreditorNo.Text, OBVEVO.Data.DBCommon.DBTypeEnum.Integer)
             OBVEVO.Data.DBCommon.SetDbValue(row, "date_in", mtbDateIn.Text, OBVEVO.Data.DBCommon.DBTypeEnum.Date)
             OBVEVO.Data.DBCommon.SetDbValue(row, "name", txtName.Text, OBVEVO.Data.DBCommon.DBTypeEnum.String)
             OBVEVO.Data.DBCommon.SetDbValue(row, "requisites", txtRequisites.Text, OBVEVO.Data.DBCommon.DBTypeEnum.String)
@@ -613,11 +613,11 @@ Public Class CreditorRegistryForm
         ts = GridHelper2.CreateTableStyle(ctlClaimGrid, _RegistryDS.CreditorClaim.TableName)
         ts.GridColumnStyles.Clear()
         With _RegistryDS.CreditorClaim
-            GridHelper2.AddTextColumn(ts, "claim_id", "claim_id", 0, OBVEVO.Data.DBCommon.DBTypeEnum.GUID)
+            GridHelper2.AddTextColumn(ts, "claim_id", "claim_id", 0, OBVEVO.Data.DBCommon.DBTypeEnum.Guid)
             GridHelper2.AddTextColumn(ts, "№ по реестру", "claim_no", 100, OBVEVO.Data.DBCommon.DBTypeEnum.String)
             GridHelper2.AddTextColumn(ts, "Дата внесения", "date_in", 100, OBVEVO.Data.DBCommon.DBTypeEnum.Date)
-            GridHelper2.AddTextColumn(ts, "Требование", "claim_sum", 160, OBVEVO.Data.DBCommon.DBTypeEnum.Money)
-            GridHelper2.AddTextColumn(ts, "Остаток", "_sum_rest", 160, OBVEVO.Data.DBCommon.DBTypeEnum.Money)
+            GridHelper2.AddTextColumn(ts, "Требование", "claim_sum", 160, OBVEVO.Data.DBCommon.DBTypeEnum.Currency)
+            GridHelper2.AddTextColumn(ts, "Остаток", "_sum_rest", 160, OBVEVO.Data.DBCommon.DBTypeEnum.Currency)
             GridHelper2.AddBoolColumn(ts, "Вкл", "include", 40, True, False)
         End With
     End Sub

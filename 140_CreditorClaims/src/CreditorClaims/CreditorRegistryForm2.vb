@@ -123,14 +123,14 @@ Public Class CreditorRegistryForm2
                 End If
             End If
             Dim tbl As CreditorRegistryDS.CreditorRegistryDataTable = _get_creditor_registry_ds.CreditorRegistry
-            SetDbValue(row, "number_line", txtNumberLine.Text, DBTypeEnum.PositiveInteger)
-            SetDbValue(row, "name", Me.txtCreditor.Text, DBTypeEnum.StringType)
-            SetDbValue(row, "requisites", Me.txtRequisites.Text, DBTypeEnum.StringType)
-            SetDbValue(row, "address", Me.txtAddress.Text, DBTypeEnum.StringType)
-            SetDbValue(row, "address_post", Me.txtAddressPost.Text, DBTypeEnum.StringType)
-            SetDbValue(row, "director", Me.txtDirector.Text, DBTypeEnum.StringType)
-            SetDbValue(row, "account", Me.txtAccount.Text, DBTypeEnum.StringType)
-            SetDbValue(row, "note", Me.txtNote.Text, DBTypeEnum.StringType)
+            SetDbValue(row, "number_line", txtNumberLine.Text, DBTypeEnum.Integer)
+            SetDbValue(row, "name", Me.txtCreditor.Text, DBTypeEnum.String)
+            SetDbValue(row, "requisites", Me.txtRequisites.Text, DBTypeEnum.String)
+            SetDbValue(row, "address", Me.txtAddress.Text, DBTypeEnum.String)
+            SetDbValue(row, "address_post", Me.txtAddressPost.Text, DBTypeEnum.String)
+            SetDbValue(row, "director", Me.txtDirector.Text, DBTypeEnum.String)
+            SetDbValue(row, "account", Me.txtAccount.Text, DBTypeEnum.String)
+            SetDbValue(row, "note", Me.txtNote.Text, DBTypeEnum.String)
             ' The second dataset was loaded from the same id and never edited, so it holds the
             ' values as they were when the form opened.
             CreditorRegistryBO.Update(row, _get_creditor_registry_new_ds.CreditorRegistry(0), False, _get_creditor_registry_ds)
@@ -275,7 +275,7 @@ Public Class CreditorRegistryForm2
             Me.txtQueue.Text = StringUtils.CreditorQueueName(.Item(0).queue, .Item(0).part, DeptorBO.IsBuilder(set_data_ds.ManagerProcedure(0).deptor_id, Nothing), Padezh.Imenitelny)
 
             ' Кредитор
-            Me.txtCreditor.Text = DBCommon.StringDBValue(get_creditor_registry_get_row, "_name", DBTypeEnum.StringType)
+            Me.txtCreditor.Text = DBCommon.StringDBValue(get_creditor_registry_get_row, "_name", DBTypeEnum.String)
             ' Taken from the constructor argument, not from the row; it is empty when none was
             ' passed.
             Me.txtNumberLine.Text = _number_line_text.ToString()
@@ -288,7 +288,7 @@ Public Class CreditorRegistryForm2
             Me.txtAddressPost.Text = set_lst_Creditor(3)
             Me.txtDirector.Text = set_lst_Creditor(4)
             Me.txtAccount.Text = set_lst_Creditor(5)
-            Me.txtNote.Text = DBCommon.StringDBValue(get_creditor_registry_get_row, "note", DBTypeEnum.StringType)
+            Me.txtNote.Text = DBCommon.StringDBValue(get_creditor_registry_get_row, "note", DBTypeEnum.String)
 
             Me.txtRequisites.ReadOnly = True
             Me.txtAddress.ReadOnly = True
@@ -423,11 +423,11 @@ Public Class CreditorRegistryForm2
         style.GridColumnStyles.Clear()
         With _get_creditor_registry_ds.CreditorClaim
             ' Width 0 hides the id but keeps it as the first column.
-            GridHelper2.AddTextColumn(style, "claim_id", "claim_id", 0, DBTypeEnum.GUIDType)
-            GridHelper2.AddTextColumn(style, "№ п/п", "number_line", 100, DBTypeEnum.StringType)
-            GridHelper2.AddTextColumn(style, "Дата возникновения", "claim_date", 120, DBTypeEnum.DateType)
-            GridHelper2.AddTextColumn(style, "Требование", "claim_sum", 160, DBTypeEnum.MoneyType)
-            GridHelper2.AddTextColumn(style, "Остаток", "_sum_rest", 160, DBTypeEnum.MoneyType)
+            GridHelper2.AddTextColumn(style, "claim_id", "claim_id", 0, DBTypeEnum.Guid)
+            GridHelper2.AddTextColumn(style, "№ п/п", "number_line", 100, DBTypeEnum.String)
+            GridHelper2.AddTextColumn(style, "Дата возникновения", "claim_date", 120, DBTypeEnum.Date)
+            GridHelper2.AddTextColumn(style, "Требование", "claim_sum", 160, DBTypeEnum.Currency)
+            GridHelper2.AddTextColumn(style, "Остаток", "_sum_rest", 160, DBTypeEnum.Currency)
         End With
 
     End Sub

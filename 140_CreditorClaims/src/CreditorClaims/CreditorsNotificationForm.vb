@@ -224,10 +224,10 @@ Partial Public Class CreditorsNotificationForm
             .DebtorInfo = DeptorBO.GetDebtorInfo(_deptorId),
             .ManagerInfo = ManagerBO.GetManagerInfo(_managerId),
             .ProcedureInfo = ManagerProcedureController.GetManagerProcedureInfo(Me._procId),
-            .AcceptApplicationDate = If(IsDBNull(ManProcRowCache("declaration_date")), String.Empty, DBCommon.StringDBValue(ManProcRowCache, "declaration_date", DBCommon.DBTypeEnum.DateType)),
+            .AcceptApplicationDate = If(IsDBNull(ManProcRowCache("declaration_date")), String.Empty, DBCommon.StringDBValue(ManProcRowCache, "declaration_date", DBCommon.DBTypeEnum.Date)),
             .PublishInfo = New PublishInfo With {
                .Number = If(ManProcRowCache.Isnewspaper_noNull(), String.Empty, ManProcRowCache.newspaper_no),
-               .Date = If(IsDBNull(ManProcRowCache("publication_date")), String.Empty, DBCommon.StringDBValue(ManProcRowCache, "publication_date", DBCommon.DBTypeEnum.DateType))
+               .Date = If(IsDBNull(ManProcRowCache("publication_date")), String.Empty, DBCommon.StringDBValue(ManProcRowCache, "publication_date", DBCommon.DBTypeEnum.Date))
                },
             .ManagerSign = GetManagerSignature(),
             .MailOutMask = defaultMailOutMask,

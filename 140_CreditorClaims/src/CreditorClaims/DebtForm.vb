@@ -135,13 +135,13 @@ Public Class DebtForm
 
             ' A new row starts as open (status 0), not collected, not written off, with a sale
             ' price of 0.
-            DBCommon.SetDbValue(debtRow, "manproc_id", Util.FormatGuid(projectId), DBCommon.DBTypeEnum.typeGuid)
+            DBCommon.SetDbValue(debtRow, "manproc_id", Util.FormatGuid(projectId), DBCommon.DBTypeEnum.Guid)
 
-            DBCommon.SetDbValue(debtRow, "DebtStatus", "0", DBCommon.DBTypeEnum.typeNumber)
-            DBCommon.SetDbValue(debtRow, "IsExact", "False", DBCommon.DBTypeEnum.typeBit)
-            DBCommon.SetDbValue(debtRow, "IsWriteOff", "False", DBCommon.DBTypeEnum.typeBit)
+            DBCommon.SetDbValue(debtRow, "DebtStatus", "0", DBCommon.DBTypeEnum.Number)
+            DBCommon.SetDbValue(debtRow, "IsExact", "False", DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(debtRow, "IsWriteOff", "False", DBCommon.DBTypeEnum.Boolean)
 
-            DBCommon.SetDbValue(debtRow, "price_sold", "0", DBCommon.DBTypeEnum.typeCurrency)
+            DBCommon.SetDbValue(debtRow, "price_sold", "0", DBCommon.DBTypeEnum.Currency)
 
             dt.AddDeptorsDebtRow(debtRow)
         End If
@@ -162,16 +162,16 @@ Public Class DebtForm
     Private Sub FleshView()
         Dim dt = debtSet.DeptorsDebt
 
-        txtNumber.Text = DBCommon.StringDBValue(debtRow, "DebtNumber", DBCommon.DBTypeEnum.typeString)
-        linkDebitor.txtText.Text = DBCommon.StringDBValue(debtRow, "DebitorName", DBCommon.DBTypeEnum.typeText)
-        txtDebitorAddress.Text = DBCommon.StringDBValue(debtRow, "DebitorAddress", DBCommon.DBTypeEnum.typeText)
+        txtNumber.Text = DBCommon.StringDBValue(debtRow, "DebtNumber", DBCommon.DBTypeEnum.String)
+        linkDebitor.txtText.Text = DBCommon.StringDBValue(debtRow, "DebitorName", DBCommon.DBTypeEnum.String)
+        txtDebitorAddress.Text = DBCommon.StringDBValue(debtRow, "DebitorAddress", DBCommon.DBTypeEnum.String)
 
-        txtDebtSumm.Text = DBCommon.StringDBValue(debtRow, "Summ", DBCommon.DBTypeEnum.typeCurrency)
-        txtEstimateSumm.Text = DBCommon.StringDBValue(debtRow, "DebtValue", DBCommon.DBTypeEnum.typeCurrency)
+        txtDebtSumm.Text = DBCommon.StringDBValue(debtRow, "Summ", DBCommon.DBTypeEnum.Currency)
+        txtEstimateSumm.Text = DBCommon.StringDBValue(debtRow, "DebtValue", DBCommon.DBTypeEnum.Currency)
 
-        txtDebitorInn.Text = DBCommon.StringDBValue(debtRow, "inn", DBCommon.DBTypeEnum.typeText)
-        txtDebitorOgrn.Text = DBCommon.StringDBValue(debtRow, "debitor_ogrn", DBCommon.DBTypeEnum.typeText)
-        txtComment.Text = DBCommon.StringDBValue(debtRow, "comment", DBCommon.DBTypeEnum.typeText)
+        txtDebitorInn.Text = DBCommon.StringDBValue(debtRow, "inn", DBCommon.DBTypeEnum.String)
+        txtDebitorOgrn.Text = DBCommon.StringDBValue(debtRow, "debitor_ogrn", DBCommon.DBTypeEnum.String)
+        txtComment.Text = DBCommon.StringDBValue(debtRow, "comment", DBCommon.DBTypeEnum.String)
         If Not debtRow.Isdebitor_contact_idNull Then
             debitorContactId = debtRow.debitor_contact_id
         End If
@@ -204,10 +204,10 @@ Public Class DebtForm
                 Else
                     txtExactDate.Text = debtRow.ExactDate.ToShortDateString
                 End If
-                txtExactSumm.Text = DBCommon.StringDBValue(debtRow, "ExactSumm", DBCommon.DBTypeEnum.typeCurrency)
+                txtExactSumm.Text = DBCommon.StringDBValue(debtRow, "ExactSumm", DBCommon.DBTypeEnum.Currency)
             Case 2
                 cmbStatus.SelectedIndex = 2
-                txtWriteOffBase.Text = DBCommon.StringDBValue(debtRow, "WriteBase", DBCommon.DBTypeEnum.typeText)
+                txtWriteOffBase.Text = DBCommon.StringDBValue(debtRow, "WriteBase", DBCommon.DBTypeEnum.String)
 
                 If debtRow.IsWriteDateNull Then
                     txtWriteOffDate.Text = ""
@@ -229,9 +229,9 @@ Public Class DebtForm
 
         cbExclude.Checked = DBCommon.BoolDBValue(debtRow, "item_exclude")
 
-        txtDebtDocumentType.Text = DBCommon.StringDBValue(debtRow, "debt_document_reason", DBCommon.DBTypeEnum.typeText)
-        txtDebtDocumentNumber.Text = DBCommon.StringDBValue(debtRow, "debt_number_reason", DBCommon.DBTypeEnum.typeText)
-        txtDebtDocumentDate.Text = DBCommon.StringDBValue(debtRow, "debt_date_reason", DBCommon.DBTypeEnum.typeText)
+        txtDebtDocumentType.Text = DBCommon.StringDBValue(debtRow, "debt_document_reason", DBCommon.DBTypeEnum.String)
+        txtDebtDocumentNumber.Text = DBCommon.StringDBValue(debtRow, "debt_number_reason", DBCommon.DBTypeEnum.String)
+        txtDebtDocumentDate.Text = DBCommon.StringDBValue(debtRow, "debt_date_reason", DBCommon.DBTypeEnum.String)
 
         ' The sold-item panel is filled from the same single row that this form edits.
         UCItemSold.LoadFromDebtor(debtSet.DeptorsDebt(0))
@@ -438,24 +438,24 @@ Public Class DebtForm
 
             Dim dt = debtSet.DeptorsDebt
 
-            DBCommon.SetDbValue(debtRow, "DebtNumber", txtNumber.Text, DBCommon.DBTypeEnum.typeString)
+            DBCommon.SetDbValue(debtRow, "DebtNumber", txtNumber.Text, DBCommon.DBTypeEnum.String)
 
 
-            DBCommon.SetDbValue(debtRow, "DebtDate", txtDate.Text, DBCommon.DBTypeEnum.typeDate)
+            DBCommon.SetDbValue(debtRow, "DebtDate", txtDate.Text, DBCommon.DBTypeEnum.Date)
 
-            DBCommon.SetDbValue(debtRow, "DebitorName", linkDebitor.txtText.Text, DBCommon.DBTypeEnum.typeText)
-            DBCommon.SetDbValue(debtRow, "DebitorAddress", txtDebitorAddress.Text, DBCommon.DBTypeEnum.typeText)
+            DBCommon.SetDbValue(debtRow, "DebitorName", linkDebitor.txtText.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(debtRow, "DebitorAddress", txtDebitorAddress.Text, DBCommon.DBTypeEnum.String)
 
-            DBCommon.SetDbValue(debtRow, "Summ", txtDebtSumm.Text, DBCommon.DBTypeEnum.typeDecimal)
-            DBCommon.SetDbValue(debtRow, "DebtValue", txtEstimateSumm.Text, DBCommon.DBTypeEnum.typeDecimal)
+            DBCommon.SetDbValue(debtRow, "Summ", txtDebtSumm.Text, DBCommon.DBTypeEnum.Decimal)
+            DBCommon.SetDbValue(debtRow, "DebtValue", txtEstimateSumm.Text, DBCommon.DBTypeEnum.Decimal)
 
-            DBCommon.SetDbValue(debtRow, "inn", txtDebitorInn.Text, DBCommon.DBTypeEnum.typeText)
-            DBCommon.SetDbValue(debtRow, "debitor_ogrn", txtDebitorOgrn.Text, DBCommon.DBTypeEnum.typeText)
-            DBCommon.SetDbValue(debtRow, "comment", txtComment.Text, DBCommon.DBTypeEnum.typeText)
+            DBCommon.SetDbValue(debtRow, "inn", txtDebitorInn.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(debtRow, "debitor_ogrn", txtDebitorOgrn.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(debtRow, "comment", txtComment.Text, DBCommon.DBTypeEnum.String)
 
-            DBCommon.SetDbValue(debtRow, "item_sold", CStr(UCItemSold.ItemSold), DBCommon.DBTypeEnum.typeBit)
+            DBCommon.SetDbValue(debtRow, "item_sold", CStr(UCItemSold.ItemSold), DBCommon.DBTypeEnum.Boolean)
             ' The price is reset to 0 here. Only the sold branch below writes the real price.
-            DBCommon.SetDbValue(debtRow, "price_sold", "0", DBCommon.DBTypeEnum.typeCurrency)
+            DBCommon.SetDbValue(debtRow, "price_sold", "0", DBCommon.DBTypeEnum.Currency)
             debtRow.has_request = chkHasRequest.Checked
             ' Both dates are set to the current time first. Only the branch for the chosen status
             ' overwrites its own date from the text box.
@@ -468,43 +468,43 @@ Public Class DebtForm
                     debtRow.SetExactSummNull()
                 Case 1  ' Взыскано
                     debtRow.DebtStatus = 1
-                    DBCommon.SetDbValue(debtRow, "ExactDate", txtExactDate.Text, DBCommon.DBTypeEnum.typeDate)
-                    DBCommon.SetDbValue(debtRow, "ExactSumm", txtExactSumm.Text, DBCommon.DBTypeEnum.typeDecimal)
+                    DBCommon.SetDbValue(debtRow, "ExactDate", txtExactDate.Text, DBCommon.DBTypeEnum.Date)
+                    DBCommon.SetDbValue(debtRow, "ExactSumm", txtExactSumm.Text, DBCommon.DBTypeEnum.Decimal)
                 Case 2  ' Списано  
                     debtRow.DebtStatus = 2
-                    DBCommon.SetDbValue(debtRow, "WriteDate", txtWriteOffDate.Text, DBCommon.DBTypeEnum.typeDate)
-                    DBCommon.SetDbValue(debtRow, "WriteBase", txtWriteOffBase.Text, DBCommon.DBTypeEnum.typeText)
+                    DBCommon.SetDbValue(debtRow, "WriteDate", txtWriteOffDate.Text, DBCommon.DBTypeEnum.Date)
+                    DBCommon.SetDbValue(debtRow, "WriteBase", txtWriteOffBase.Text, DBCommon.DBTypeEnum.String)
                     debtRow.SetExactSummNull()
                 Case 3  ' Продано      
                     debtRow.DebtStatus = 3
-                    DBCommon.SetDbValue(debtRow, "price_sold", UCItemSold.PriceSold, DBCommon.DBTypeEnum.typeCurrency)
-                    DBCommon.SetDbValue(debtRow, "date_sold", UCItemSold.SoldDate, DBCommon.DBTypeEnum.typeDate)
-                    DBCommon.SetDbValue(debtRow, "sold_contract_number", UCItemSold.SoldContractNumber, DBCommon.DBTypeEnum.typeText)
+                    DBCommon.SetDbValue(debtRow, "price_sold", UCItemSold.PriceSold, DBCommon.DBTypeEnum.Currency)
+                    DBCommon.SetDbValue(debtRow, "date_sold", UCItemSold.SoldDate, DBCommon.DBTypeEnum.Date)
+                    DBCommon.SetDbValue(debtRow, "sold_contract_number", UCItemSold.SoldContractNumber, DBCommon.DBTypeEnum.String)
                     debtRow.SetExactSummNull()
             End Select
 
-            DBCommon.SetDbValue(debtRow, "item_exclude", CStr(cbExclude.Checked), DBCommon.DBTypeEnum.typeBit)
+            DBCommon.SetDbValue(debtRow, "item_exclude", CStr(cbExclude.Checked), DBCommon.DBTypeEnum.Boolean)
 
-            DBCommon.SetDbValue(debtRow, "debt_document_reason", txtDebtDocumentType.Text, DBCommon.DBTypeEnum.typeText)
-            DBCommon.SetDbValue(debtRow, "debt_date_reason", txtDebtDocumentDate.Text, DBCommon.DBTypeEnum.typeDate)
-            DBCommon.SetDbValue(debtRow, "debt_number_reason", txtDebtDocumentNumber.Text, DBCommon.DBTypeEnum.typeText)
+            DBCommon.SetDbValue(debtRow, "debt_document_reason", txtDebtDocumentType.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(debtRow, "debt_date_reason", txtDebtDocumentDate.Text, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(debtRow, "debt_number_reason", txtDebtDocumentNumber.Text, DBCommon.DBTypeEnum.String)
 
             ' The contact ID is written only after a contact was loaded or picked. Otherwise the
             ' column keeps its stored value.
             If debitorContactId <> Guid.Empty Then
-                DBCommon.SetDbValue(debtRow, "debitor_contact_id", debitorContactId.ToString(), DBCommon.DBTypeEnum.typeGuid)
+                DBCommon.SetDbValue(debtRow, "debitor_contact_id", debitorContactId.ToString(), DBCommon.DBTypeEnum.Guid)
             End If
 
             ' The analysis columns are written only when a result was loaded or received.
             If Not IsNothing(analyseData) Then
-                DBCommon.SetDbValue(debtRow, "analyse_data", JsonConvert.SerializeObject(analyseData), DBCommon.DBTypeEnum.typeText)
-                DBCommon.SetDbValue(debtRow, "analyse_price", analyseData.MimelioPrice, DBCommon.DBTypeEnum.typeCurrency)
+                DBCommon.SetDbValue(debtRow, "analyse_data", JsonConvert.SerializeObject(analyseData), DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(debtRow, "analyse_price", analyseData.MimelioPrice, DBCommon.DBTypeEnum.Currency)
             End If
 
             ' The request hash and revision are cleared on every save, whether or not an analysis
             ' result is present.
-            DBCommon.SetDbValue(debtRow, "analyse_request_hash", String.Empty, DBCommon.DBTypeEnum.typeText)
-            DBCommon.SetDbValue(debtRow, "analyse_revision", String.Empty, DBCommon.DBTypeEnum.typeString)
+            DBCommon.SetDbValue(debtRow, "analyse_request_hash", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(debtRow, "analyse_revision", String.Empty, DBCommon.DBTypeEnum.String)
 
             ' Update or Create is chosen by the flag captured in the constructor, not by the
             ' current debtId.

@@ -209,9 +209,9 @@ Namespace CreditorClaims
 
                     Dim value = New With {.status = True,
                         .payment_date = IIf(IsDBNull(accTr("payment_date")), String.Empty,
-                                            OBVEVO.Data.DBCommon.StringDBValue(accTr, "payment_date", OBVEVO.Data.DBCommon.DBTypeEnum.DateType)),
+                                            OBVEVO.Data.DBCommon.StringDBValue(accTr, "payment_date", OBVEVO.Data.DBCommon.DBTypeEnum.Date)),
                         .payer = IIf(IsDBNull(accTr("payer")), String.Empty,
-                                     OBVEVO.Data.DBCommon.StringDBValue(accTr, "payer", OBVEVO.Data.DBCommon.DBTypeEnum.StringType)),
+                                     OBVEVO.Data.DBCommon.StringDBValue(accTr, "payer", OBVEVO.Data.DBCommon.DBTypeEnum.String)),
                         .amount = accTr.amount.ToString().Replace(",", "."),
                         .transaction_id = accTr.transaction_id
                     }

@@ -32,26 +32,26 @@ Partial Public Class DebtorForm
                     Text = "Свойства предприятия — " & .Item(0).name
                 End If
 
-                txtFullName.Text = DBCommon.StringDBValue(.Item(0), "fullname", DBCommon.DBTypeEnum.DefaultString)
-                txtName.Text = DBCommon.StringDBValue(.Item(0), "name", DBCommon.DBTypeEnum.DefaultString)
+                txtFullName.Text = DBCommon.StringDBValue(.Item(0), "fullname", DBCommon.DBTypeEnum.String)
+                txtName.Text = DBCommon.StringDBValue(.Item(0), "name", DBCommon.DBTypeEnum.String)
                 cmbCategory.Enabled = Not BO.DeptorBO.IsBuilder(DebtorRow)
-                cmbCategory.Text = DBCommon.StringDBValue(.Item(0), "category", DBCommon.DBTypeEnum.DefaultString)
-                txtINN.Text = DBCommon.StringDBValue(.Item(0), "inn", DBCommon.DBTypeEnum.DefaultString)
-                txtKPP.Text = DBCommon.StringDBValue(.Item(0), "kpp", DBCommon.DBTypeEnum.DefaultString)
-                txtRegFSS.Text = DBCommon.StringDBValue(.Item(0), "fss_reg", DBCommon.DBTypeEnum.DefaultString)
-                txtRegPFR.Text = DBCommon.StringDBValue(.Item(0), "pfr_reg", DBCommon.DBTypeEnum.DefaultString)
+                cmbCategory.Text = DBCommon.StringDBValue(.Item(0), "category", DBCommon.DBTypeEnum.String)
+                txtINN.Text = DBCommon.StringDBValue(.Item(0), "inn", DBCommon.DBTypeEnum.String)
+                txtKPP.Text = DBCommon.StringDBValue(.Item(0), "kpp", DBCommon.DBTypeEnum.String)
+                txtRegFSS.Text = DBCommon.StringDBValue(.Item(0), "fss_reg", DBCommon.DBTypeEnum.String)
+                txtRegPFR.Text = DBCommon.StringDBValue(.Item(0), "pfr_reg", DBCommon.DBTypeEnum.String)
 
                 If DBCommon.IntDBValue(.Item(0), "manager_type", 0) = 2 Then
                     rbTypeUrlico.Checked = True
                 Else
                     rbTypeFizlico.Checked = True
                 End If
-                ctlPhonePicker.PhoneCode = DBCommon.StringDBValue(.Item(0), "phone_code", DBCommon.DBTypeEnum.DefaultString)
-                ctlPhonePicker.Phone = DBCommon.StringDBValue(.Item(0), "phone", DBCommon.DBTypeEnum.DefaultString)
-                ctlPhonePicker.Fax = DBCommon.StringDBValue(.Item(0), "fax", DBCommon.DBTypeEnum.DefaultString)
-                ctlPhonePicker.CellPhone = DBCommon.StringDBValue(.Item(0), "celphone", DBCommon.DBTypeEnum.DefaultString)
-                ctlPhonePicker.Email = DBCommon.StringDBValue(.Item(0), "email", DBCommon.DBTypeEnum.DefaultString)
-                txtIndex.Text = DBCommon.StringDBValue(.Item(0), "post_index", DBCommon.DBTypeEnum.DefaultString)
+                ctlPhonePicker.PhoneCode = DBCommon.StringDBValue(.Item(0), "phone_code", DBCommon.DBTypeEnum.String)
+                ctlPhonePicker.Phone = DBCommon.StringDBValue(.Item(0), "phone", DBCommon.DBTypeEnum.String)
+                ctlPhonePicker.Fax = DBCommon.StringDBValue(.Item(0), "fax", DBCommon.DBTypeEnum.String)
+                ctlPhonePicker.CellPhone = DBCommon.StringDBValue(.Item(0), "celphone", DBCommon.DBTypeEnum.String)
+                ctlPhonePicker.Email = DBCommon.StringDBValue(.Item(0), "email", DBCommon.DBTypeEnum.String)
+                txtIndex.Text = DBCommon.StringDBValue(.Item(0), "post_index", DBCommon.DBTypeEnum.String)
 
                 ' The region is chosen in this order: a known id_region, then the region1 text if
                 ' it maps to a code, then region1 as free text. Only the free-text case leaves the
@@ -66,21 +66,21 @@ Partial Public Class DebtorForm
                     ' The style must be DropDown before the free-text branch sets Text. A
                     ' DropDownList accepts only list items and would drop an unknown region name.
                     cmbRegion.DropDownStyle = ComboBoxStyle.DropDown
-                    Dim dbCode As String = RegionAddressHelper.CodeByRegion(DBCommon.StringDBValue(.Item(0), "region1", DBCommon.DBTypeEnum.DefaultString), False)
+                    Dim dbCode As String = RegionAddressHelper.CodeByRegion(DBCommon.StringDBValue(.Item(0), "region1", DBCommon.DBTypeEnum.String), False)
                     'Регион по наименованию
                     If Not String.IsNullOrEmpty(dbCode) Then
                         cmbRegion.DropDownStyle = ComboBoxStyle.DropDownList
                         cmbRegion.SelectedValue = String.Format("{0:00}", dbCode)
                     Else
                         'Своё значение
-                        cmbRegion.SelectedValue = DBCommon.StringDBValue(.Item(0), "region1", DBCommon.DBTypeEnum.DefaultString)
-                        cmbRegion.Text = DBCommon.StringDBValue(.Item(0), "region1", DBCommon.DBTypeEnum.DefaultString)
+                        cmbRegion.SelectedValue = DBCommon.StringDBValue(.Item(0), "region1", DBCommon.DBTypeEnum.String)
+                        cmbRegion.Text = DBCommon.StringDBValue(.Item(0), "region1", DBCommon.DBTypeEnum.String)
                     End If
                 End If
 
-                txtCity.Text = DBCommon.StringDBValue(.Item(0), "city", DBCommon.DBTypeEnum.DefaultString)
-                txtAddress.Text = DBCommon.StringDBValue(.Item(0), "a_address", DBCommon.DBTypeEnum.DefaultString)
-                txtIndex2.Text = DBCommon.StringDBValue(.Item(0), "post_index2", DBCommon.DBTypeEnum.DefaultString)
+                txtCity.Text = DBCommon.StringDBValue(.Item(0), "city", DBCommon.DBTypeEnum.String)
+                txtAddress.Text = DBCommon.StringDBValue(.Item(0), "a_address", DBCommon.DBTypeEnum.String)
+                txtIndex2.Text = DBCommon.StringDBValue(.Item(0), "post_index2", DBCommon.DBTypeEnum.String)
                 ' The actual-address region follows the same order, using id_region_fact and
                 ' region2.
                 If Not .Item(0).Isid_region_factNull AndAlso Not String.IsNullOrEmpty(RegionAddressHelper.RegionByCode(.Item(0).id_region_fact)) Then
@@ -89,28 +89,28 @@ Partial Public Class DebtorForm
                     cmbRegion2.SelectedValue = String.Format("{0:00}", .Item(0).id_region_fact)
                 Else
                     cmbRegion2.DropDownStyle = ComboBoxStyle.DropDown
-                    Dim dbCode As String = RegionAddressHelper.CodeByRegion(DBCommon.StringDBValue(.Item(0), "region2", DBCommon.DBTypeEnum.DefaultString), False)
+                    Dim dbCode As String = RegionAddressHelper.CodeByRegion(DBCommon.StringDBValue(.Item(0), "region2", DBCommon.DBTypeEnum.String), False)
                     'Регион по наименованию
                     If Not String.IsNullOrEmpty(dbCode) Then
                         cmbRegion2.DropDownStyle = ComboBoxStyle.DropDownList
                         cmbRegion2.SelectedValue = String.Format("{0:00}", dbCode)
                     Else
                         'Своё значение
-                        cmbRegion2.SelectedValue = DBCommon.StringDBValue(.Item(0), "region2", DBCommon.DBTypeEnum.DefaultString)
-                        cmbRegion2.Text = DBCommon.StringDBValue(.Item(0), "region2", DBCommon.DBTypeEnum.DefaultString)
+                        cmbRegion2.SelectedValue = DBCommon.StringDBValue(.Item(0), "region2", DBCommon.DBTypeEnum.String)
+                        cmbRegion2.Text = DBCommon.StringDBValue(.Item(0), "region2", DBCommon.DBTypeEnum.String)
                     End If
                 End If
-                txtCity2.Text = DBCommon.StringDBValue(.Item(0), "city2", DBCommon.DBTypeEnum.DefaultString)
-                txtAddress2.Text = DBCommon.StringDBValue(.Item(0), "a_address2", DBCommon.DBTypeEnum.DefaultString)
+                txtCity2.Text = DBCommon.StringDBValue(.Item(0), "city2", DBCommon.DBTypeEnum.String)
+                txtAddress2.Text = DBCommon.StringDBValue(.Item(0), "a_address2", DBCommon.DBTypeEnum.String)
 
-                txtOgrn.Text = DBCommon.StringDBValue(.Item(0), "ogrn", DBCommon.DBTypeEnum.DefaultString)
-                txtOkved.Text = DBCommon.StringDBValue(.Item(0), "okved", DBCommon.DBTypeEnum.DefaultString)
-                txtOkpo.Text = DBCommon.StringDBValue(.Item(0), "okpo", DBCommon.DBTypeEnum.DefaultString)
-                txtManagerFirstName.Text = DBCommon.StringDBValue(.Item(0), "manager_firstname", DBCommon.DBTypeEnum.DefaultString)
-                txtManagerLastName.Text = DBCommon.StringDBValue(.Item(0), "manager_lastname", DBCommon.DBTypeEnum.DefaultString)
-                txtManagerMiddleName.Text = DBCommon.StringDBValue(.Item(0), "manager_middlename", DBCommon.DBTypeEnum.DefaultString)
-                txtEmployer.Text = DBCommon.StringDBValue(.Item(0), "employer", DBCommon.DBTypeEnum.DefaultInteger)
-                txtActivity.Text = DBCommon.StringDBValue(.Item(0), "activity", DBCommon.DBTypeEnum.DefaultString)
+                txtOgrn.Text = DBCommon.StringDBValue(.Item(0), "ogrn", DBCommon.DBTypeEnum.String)
+                txtOkved.Text = DBCommon.StringDBValue(.Item(0), "okved", DBCommon.DBTypeEnum.String)
+                txtOkpo.Text = DBCommon.StringDBValue(.Item(0), "okpo", DBCommon.DBTypeEnum.String)
+                txtManagerFirstName.Text = DBCommon.StringDBValue(.Item(0), "manager_firstname", DBCommon.DBTypeEnum.String)
+                txtManagerLastName.Text = DBCommon.StringDBValue(.Item(0), "manager_lastname", DBCommon.DBTypeEnum.String)
+                txtManagerMiddleName.Text = DBCommon.StringDBValue(.Item(0), "manager_middlename", DBCommon.DBTypeEnum.String)
+                txtEmployer.Text = DBCommon.StringDBValue(.Item(0), "employer", DBCommon.DBTypeEnum.Integer)
+                txtActivity.Text = DBCommon.StringDBValue(.Item(0), "activity", DBCommon.DBTypeEnum.String)
 
                 If Not .Item(0).Isifns_idNull Then
                     ' The tax office contact is looked up by ifns_id, and its row 0 must exist.
@@ -119,7 +119,7 @@ Partial Public Class DebtorForm
                     linkIFNS.Tag = BO.ContactBO.GetById(.Item(0).ifns_id, Nothing).Contact.Item(0).contact_id
                 End If
 
-                txtEGRULExclusionNumber.Text = DBCommon.StringDBValue(.Item(0), "egrulexclusionnumber", DBCommon.DBTypeEnum.DefaultString)
+                txtEGRULExclusionNumber.Text = DBCommon.StringDBValue(.Item(0), "egrulexclusionnumber", DBCommon.DBTypeEnum.String)
                 ' Util.MinDate in the column is shown as an empty exclusion date, the same as
                 ' null.
                 If .Item(0).IsegrulexclusiondateNull OrElse .Item(0).egrulexclusiondate = Util.MinDate Then
@@ -139,42 +139,42 @@ Partial Public Class DebtorForm
                     ' so the default goes out with the next save.
                     SetDefaultTerritoryFactor(.Item(0))
                 Else
-                    txtTerritoryFactor.Text = DBCommon.StringDBValue(.Item(0), "territoryfactor", DBCommon.DBTypeEnum.DefaultDouble)
+                    txtTerritoryFactor.Text = DBCommon.StringDBValue(.Item(0), "territoryfactor", DBCommon.DBTypeEnum.Double)
                 End If
 
-                mtbPhysicalDateBirth.Text = DBCommon.StringDBValue(.Item(0), "date_birth", DBCommon.DBTypeEnum.DateNull)
+                mtbPhysicalDateBirth.Text = DBCommon.StringDBValue(.Item(0), "date_birth", DBCommon.DBTypeEnum.Date)
 
                 Dim PassportDate As DateTime? = Nothing
                 If Not .Item(0).Ispassport_dateNull Then
                     PassportDate = .Item(0).passport_date
                 End If
 
-                Dim PI As New OBVEVO.Domain.PassportDocument.PassportInfo() With {.Serial = DBCommon.StringDBValue(.Item(0), "passport_series", DBCommon.DBTypeEnum.DefaultString),
-                                      .Number = DBCommon.StringDBValue(.Item(0), "passport_number", DBCommon.DBTypeEnum.DefaultString),
-                                      .GivenCode = DBCommon.StringDBValue(.Item(0), "passport_code", DBCommon.DBTypeEnum.DefaultString),
-                                      .GivenBy = DBCommon.StringDBValue(.Item(0), "passport_given", DBCommon.DBTypeEnum.DefaultString),
+                Dim PI As New OBVEVO.Domain.PassportDocument.PassportInfo() With {.Serial = DBCommon.StringDBValue(.Item(0), "passport_series", DBCommon.DBTypeEnum.String),
+                                      .Number = DBCommon.StringDBValue(.Item(0), "passport_number", DBCommon.DBTypeEnum.String),
+                                      .GivenCode = DBCommon.StringDBValue(.Item(0), "passport_code", DBCommon.DBTypeEnum.String),
+                                      .GivenBy = DBCommon.StringDBValue(.Item(0), "passport_given", DBCommon.DBTypeEnum.String),
                                       .GivenDate = PassportDate}
                 lnkPassport.Passport = PI
 
-                tbPhysicalFirstName.Text = DBCommon.StringDBValue(.Item(0), "first_name", DBCommon.DBTypeEnum.DefaultString)
+                tbPhysicalFirstName.Text = DBCommon.StringDBValue(.Item(0), "first_name", DBCommon.DBTypeEnum.String)
                 ' INN and OGRN come from the same columns for both the company and the citizen
                 ' views, so both text boxes start with the same value.
                 tbPhysicalINN.Text = txtINN.Text
-                tbPhysicalLastName.Text = DBCommon.StringDBValue(.Item(0), "last_name", DBCommon.DBTypeEnum.DefaultString)
-                tbPhysicalMiddlename.Text = DBCommon.StringDBValue(.Item(0), "middle_name", DBCommon.DBTypeEnum.DefaultString)
+                tbPhysicalLastName.Text = DBCommon.StringDBValue(.Item(0), "last_name", DBCommon.DBTypeEnum.String)
+                tbPhysicalMiddlename.Text = DBCommon.StringDBValue(.Item(0), "middle_name", DBCommon.DBTypeEnum.String)
                 tbPhysicalOGRN.Text = txtOgrn.Text
-                tbPhysicalPlaceBirth.Text = DBCommon.StringDBValue(.Item(0), "place_birth", DBCommon.DBTypeEnum.DefaultString)
-                mtbPhysicalSNILS.Text = DBCommon.StringDBValue(.Item(0), "snils", DBCommon.DBTypeEnum.DefaultString)
+                tbPhysicalPlaceBirth.Text = DBCommon.StringDBValue(.Item(0), "place_birth", DBCommon.DBTypeEnum.String)
+                mtbPhysicalSNILS.Text = DBCommon.StringDBValue(.Item(0), "snils", DBCommon.DBTypeEnum.String)
                 ' These Boolean flags are assigned from the column text through implicit
                 ' conversion, so the stored value must read as True or False.
-                rbPhysicalMan.Checked = DBCommon.StringDBValue(.Item(0), "sex", DBCommon.DBTypeEnum.DefaultString)
-                rbIsEmployable.Checked = DBCommon.StringDBValue(.Item(0), "is_employable", DBCommon.DBTypeEnum.DefaultString)
-                rbIsPensioner.Checked = DBCommon.StringDBValue(.Item(0), "is_pensioner", DBCommon.DBTypeEnum.DefaultString)
-                mtbDeathDate.Text = DBCommon.StringDBValue(.Item(0), "date_death", DBCommon.DBTypeEnum.DateNull)
-                txtDeceasedInfoNumber.Text = DBCommon.StringDBValue(.Item(0), "deceased_info_number", DBCommon.DBTypeEnum.DefaultString)
-                txtDeceasedInfoSeries.Text = DBCommon.StringDBValue(.Item(0), "deceased_info_series", DBCommon.DBTypeEnum.DefaultString)
-                mtbDeceasedInfoGivenDate.Text = DBCommon.StringDBValue(.Item(0), "deceased_info_given_date", DBCommon.DBTypeEnum.DateNull)
-                cbDeregistered.Checked = DBCommon.StringDBValue(.Item(0), "deregistred", DBCommon.DBTypeEnum.DefaultString)
+                rbPhysicalMan.Checked = DBCommon.StringDBValue(.Item(0), "sex", DBCommon.DBTypeEnum.String)
+                rbIsEmployable.Checked = DBCommon.StringDBValue(.Item(0), "is_employable", DBCommon.DBTypeEnum.String)
+                rbIsPensioner.Checked = DBCommon.StringDBValue(.Item(0), "is_pensioner", DBCommon.DBTypeEnum.String)
+                mtbDeathDate.Text = DBCommon.StringDBValue(.Item(0), "date_death", DBCommon.DBTypeEnum.Date)
+                txtDeceasedInfoNumber.Text = DBCommon.StringDBValue(.Item(0), "deceased_info_number", DBCommon.DBTypeEnum.String)
+                txtDeceasedInfoSeries.Text = DBCommon.StringDBValue(.Item(0), "deceased_info_series", DBCommon.DBTypeEnum.String)
+                mtbDeceasedInfoGivenDate.Text = DBCommon.StringDBValue(.Item(0), "deceased_info_given_date", DBCommon.DBTypeEnum.Date)
+                cbDeregistered.Checked = DBCommon.StringDBValue(.Item(0), "deregistred", DBCommon.DBTypeEnum.String)
 
                 ' Receiver data is filled from the same row after the main fields.
                 MassiveLivingWageRepaymentHelper.FillReceiverData(_paymentReceiverInfo, .Item(0))

@@ -90,7 +90,7 @@ Partial Public Class DebtorForm
                 ' the typed region name maps to an integer code, so unrecognised text leaves it
                 ' null.
                 If cmbRegion.SelectedIndex > -1 Then
-                    DBCommon.SetDbValue(r, "id_region", CStr(cmbRegion.SelectedValue), DBCommon.DBTypeEnum.dbInt)
+                    DBCommon.SetDbValue(r, "id_region", CStr(cmbRegion.SelectedValue), DBCommon.DBTypeEnum.Integer)
                 Else
                     '2. Если id не задан вручную - выполняем попытку определить регион по имени
                     r.Setid_regionNull()
@@ -99,7 +99,7 @@ Partial Public Class DebtorForm
                         Dim idd As Integer = -1
 
                         If Integer.TryParse(cd, idd) Then
-                            DBCommon.SetDbValue(r, "id_region", CStr(idd), DBCommon.DBTypeEnum.dbInt)
+                            DBCommon.SetDbValue(r, "id_region", CStr(idd), DBCommon.DBTypeEnum.Integer)
                         End If
                     End If
                 End If
@@ -113,7 +113,7 @@ Partial Public Class DebtorForm
                 ' This follows the same rule as the first address: the selected id, else an
                 ' integer code looked up from the name, else null.
                 If cmbRegion2.SelectedIndex > -1 Then
-                    DBCommon.SetDbValue(r, "id_region_fact", CStr(cmbRegion2.SelectedValue), DBCommon.DBTypeEnum.dbInt)
+                    DBCommon.SetDbValue(r, "id_region_fact", CStr(cmbRegion2.SelectedValue), DBCommon.DBTypeEnum.Integer)
                 Else
                     '2. Если id не задан вручную - выполняем попытку определить регион по имени
                     r.Setid_region_factNull()
@@ -122,17 +122,17 @@ Partial Public Class DebtorForm
                         Dim idd As Integer = -1
 
                         If Integer.TryParse(cd, idd) Then
-                            DBCommon.SetDbValue(r, "id_region_fact", CStr(idd), DBCommon.DBTypeEnum.dbInt)
+                            DBCommon.SetDbValue(r, "id_region_fact", CStr(idd), DBCommon.DBTypeEnum.Integer)
                         End If
                     End If
                 End If
                 '- потребовалось для очтета ОБщей юридической поддержки
                 If Not IsNothing(act) Then
                     DBCommon.SetDbValue(r, "account", act.account)
-                    DBCommon.SetDbValue(r, "account_contact_id", Util.FormatGuid(act.account_contact_id), DBCommon.DBTypeEnum.dbGuid)
+                    DBCommon.SetDbValue(r, "account_contact_id", Util.FormatGuid(act.account_contact_id), DBCommon.DBTypeEnum.Guid)
                 Else
                     DBCommon.SetDbValue(r, "account", "")
-                    DBCommon.SetDbValue(r, "account_contact_id", "", DBCommon.DBTypeEnum.dbGuid)
+                    DBCommon.SetDbValue(r, "account_contact_id", "", DBCommon.DBTypeEnum.Guid)
                 End If
 
                 DBCommon.SetDbValue(r, "fss_reg", txtRegFSS.Text.Trim)
@@ -141,23 +141,23 @@ Partial Public Class DebtorForm
                 DBCommon.SetDbValue(r, "okved", txtOkved.Text.Trim)
                 DBCommon.SetDbValue(r, "okpo", txtOkpo.Text.Trim)
 
-                DBCommon.SetDbValue(r, "manager_type", IIf(rbTypeFizlico.Checked, "1", "2"), DBCommon.DBTypeEnum.dbInt)
+                DBCommon.SetDbValue(r, "manager_type", IIf(rbTypeFizlico.Checked, "1", "2"), DBCommon.DBTypeEnum.Integer)
                 DBCommon.SetDbValue(r, "manager_middlename", txtManagerMiddleName.Text)
-                DBCommon.SetDbValue(r, "employer", txtEmployer.Text, DBCommon.DBTypeEnum.dbInt)
+                DBCommon.SetDbValue(r, "employer", txtEmployer.Text, DBCommon.DBTypeEnum.Integer)
                 DBCommon.SetDbValue(r, "activity", txtActivity.Text)
 
                 ' The Tag holds the chosen tax office Guid. Nothing means none is chosen.
                 If linkIFNS.Tag Is Nothing Then
-                    DBCommon.SetDbValue(r, "ifns_id", "", DBCommon.DBTypeEnum.dbGuid)
+                    DBCommon.SetDbValue(r, "ifns_id", "", DBCommon.DBTypeEnum.Guid)
                 Else
-                    DBCommon.SetDbValue(r, "ifns_id", Util.FormatGuid(CType(linkIFNS.Tag, Guid)), DBCommon.DBTypeEnum.dbGuid)
+                    DBCommon.SetDbValue(r, "ifns_id", Util.FormatGuid(CType(linkIFNS.Tag, Guid)), DBCommon.DBTypeEnum.Guid)
                 End If
 
                 DBCommon.SetDbValue(r, "egrulexclusionnumber", txtEGRULExclusionNumber.Text.Trim)
 
-                DBCommon.SetDbValue(r, "egrulexclusiondate", mtbEGRULExclusionDate.ValidateText(), DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(r, "egrulexclusiondate", mtbEGRULExclusionDate.ValidateText(), DBCommon.DBTypeEnum.Date)
 
-                DBCommon.SetDbValue(r, "territoryfactor", txtTerritoryFactor.Text.Trim, DBCommon.DBTypeEnum.dbFloat)
+                DBCommon.SetDbValue(r, "territoryfactor", txtTerritoryFactor.Text.Trim, DBCommon.DBTypeEnum.Double)
 
                 ' Any failure to read or map the selected security level falls back to Standart.
                 Dim sl As DBCommon.SecurityLevels
@@ -166,7 +166,7 @@ Partial Public Class DebtorForm
                 Catch
                     sl = DBCommon.SecurityLevels.Standart
                 End Try
-                DBCommon.SetDbValue(r, "securitylevel", CInt(sl).ToString, DBCommon.DBTypeEnum.dbInt)
+                DBCommon.SetDbValue(r, "securitylevel", CInt(sl).ToString, DBCommon.DBTypeEnum.Integer)
 
                 ' These name parts must be set before the private-person branch, which builds
                 ' fullname and name from the row's fields.
@@ -174,11 +174,11 @@ Partial Public Class DebtorForm
                 DBCommon.SetDbValue(r, "last_name", tbPhysicalLastName.Text)
                 DBCommon.SetDbValue(r, "middle_name", tbPhysicalMiddlename.Text)
                 ' пол
-                DBCommon.SetDbValue(r, "sex", rbPhysicalMan.Checked.ToString, DBCommon.DBTypeEnum.dbBool)
+                DBCommon.SetDbValue(r, "sex", rbPhysicalMan.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
                 ' имеет работу
-                DBCommon.SetDbValue(r, "is_employable", rbIsEmployable.Checked.ToString, DBCommon.DBTypeEnum.dbBool)
+                DBCommon.SetDbValue(r, "is_employable", rbIsEmployable.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
                 ' пенсионер
-                DBCommon.SetDbValue(r, "is_pensioner", rbIsPensioner.Checked.ToString, DBCommon.DBTypeEnum.dbBool)
+                DBCommon.SetDbValue(r, "is_pensioner", rbIsPensioner.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
 
                 Dim snils As String = Nothing
                 ' SNILS is stored only when the mask is completely filled. Partial input is stored
@@ -192,10 +192,10 @@ Partial Public Class DebtorForm
                 DBCommon.SetDbValue(r, "passport_number", lnkPassport.Passport.Number)
                 DBCommon.SetDbValue(r, "passport_code", lnkPassport.Passport.GivenCode)
                 DBCommon.SetDbValue(r, "passport_given", lnkPassport.Passport.GivenBy)
-                DBCommon.SetDbValue(r, "passport_date", If(lnkPassport.Passport.GivenDate.HasValue, lnkPassport.Passport.GivenDate.GetValueOrDefault.ToShortDateString, String.Empty), DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(r, "passport_date", If(lnkPassport.Passport.GivenDate.HasValue, lnkPassport.Passport.GivenDate.GetValueOrDefault.ToShortDateString, String.Empty), DBCommon.DBTypeEnum.Date)
                 ' The date is stored only when the masked text validates. Otherwise an empty
                 ' string is passed.
-                DBCommon.SetDbValue(r, "date_birth", If(mtbPhysicalDateBirth.ValidateText IsNot Nothing, mtbPhysicalDateBirth.Text, String.Empty), DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(r, "date_birth", If(mtbPhysicalDateBirth.ValidateText IsNot Nothing, mtbPhysicalDateBirth.Text, String.Empty), DBCommon.DBTypeEnum.Date)
                 DBCommon.SetDbValue(r, "place_birth", tbPhysicalPlaceBirth.Text)
                 DBCommon.SetDbValue(r, "email", ctlPhonePicker.Email)
 
@@ -205,10 +205,10 @@ Partial Public Class DebtorForm
                 Dim perv_passport_info As String = New JavaScriptSerializer().Serialize(CollectPreviousPassports())
                 DBCommon.SetDbValue(r, "previous_passport_info", perv_passport_info)
                 'Умер
-                DBCommon.SetDbValue(r, "date_death", If(mtbDeathDate.ValidateText IsNot Nothing, mtbDeathDate.Text, String.Empty), DBCommon.DBTypeEnum.dbDate)
-                DBCommon.SetDbValue(r, "deceased_info_series", txtDeceasedInfoSeries.Text, DBCommon.DBTypeEnum.dbString)
-                DBCommon.SetDbValue(r, "deceased_info_number", txtDeceasedInfoNumber.Text, DBCommon.DBTypeEnum.dbString)
-                DBCommon.SetDbValue(r, "deceased_info_given_date", If(mtbDeceasedInfoGivenDate.ValidateText IsNot Nothing, mtbDeceasedInfoGivenDate.Text, String.Empty), DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(r, "date_death", If(mtbDeathDate.ValidateText IsNot Nothing, mtbDeathDate.Text, String.Empty), DBCommon.DBTypeEnum.Date)
+                DBCommon.SetDbValue(r, "deceased_info_series", txtDeceasedInfoSeries.Text, DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(r, "deceased_info_number", txtDeceasedInfoNumber.Text, DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(r, "deceased_info_given_date", If(mtbDeceasedInfoGivenDate.ValidateText IsNot Nothing, mtbDeceasedInfoGivenDate.Text, String.Empty), DBCommon.DBTypeEnum.Date)
                 If _flagSecond Then
                     '!!! Скрытые поля предполагается заполнять значениями по умолчанию
                     DBCommon.SetDbValue(r, "category", "Физическое лицо")
@@ -219,10 +219,10 @@ Partial Public Class DebtorForm
 
                     r.manager_firstname = txtManagerFirstName.Text
 
-                    DBCommon.SetDbValue(r, "manager_type", IIf(rbTypeFizlico.Checked, "1", "2"), DBCommon.DBTypeEnum.dbInt)
+                    DBCommon.SetDbValue(r, "manager_type", IIf(rbTypeFizlico.Checked, "1", "2"), DBCommon.DBTypeEnum.Integer)
                     r.Setmanager_lastnameNull()
-                    DBCommon.SetDbValue(r, "inn", tbPhysicalINN.Text.Trim, DBCommon.DBTypeEnum.dbString)
-                    DBCommon.SetDbValue(r, "ogrn", tbPhysicalOGRN.Text.Trim, DBCommon.DBTypeEnum.dbString)
+                    DBCommon.SetDbValue(r, "inn", tbPhysicalINN.Text.Trim, DBCommon.DBTypeEnum.String)
+                    DBCommon.SetDbValue(r, "ogrn", tbPhysicalOGRN.Text.Trim, DBCommon.DBTypeEnum.String)
 
 
                     DBCommon.SetDbValue(r, "json", UcPhysicalProps1.Content)
@@ -233,11 +233,11 @@ Partial Public Class DebtorForm
                         _paymentReceiverInfo = UcReceivingPaymentsTab1.Content
                     End If
 
-                    DBCommon.SetDbValue(r, "is_receive_living_wage", _paymentReceiverInfo.IsReceive, DBCommon.DBTypeEnum.dbBool)
-                    DBCommon.SetDbValue(r, "transfer_living_wage_kind", CInt(_paymentReceiverInfo.TransferKind), DBCommon.DBTypeEnum.dbInt)
+                    DBCommon.SetDbValue(r, "is_receive_living_wage", _paymentReceiverInfo.IsReceive, DBCommon.DBTypeEnum.Boolean)
+                    DBCommon.SetDbValue(r, "transfer_living_wage_kind", CInt(_paymentReceiverInfo.TransferKind), DBCommon.DBTypeEnum.Integer)
                     ' The living wage is marked confirmed for every transfer kind except Credits.
-                    DBCommon.SetDbValue(r, "is_confirmed_living_wage", _paymentReceiverInfo.TransferKind <> TransferKindEnum.Credits, DBCommon.DBTypeEnum.dbBool)
-                    DBCommon.SetDbValue(r, "living_wage_account_group", CInt(_paymentReceiverInfo.AccountGroup), DBCommon.DBTypeEnum.dbInt)
+                    DBCommon.SetDbValue(r, "is_confirmed_living_wage", _paymentReceiverInfo.TransferKind <> TransferKindEnum.Credits, DBCommon.DBTypeEnum.Boolean)
+                    DBCommon.SetDbValue(r, "living_wage_account_group", CInt(_paymentReceiverInfo.AccountGroup), DBCommon.DBTypeEnum.Integer)
 
                     ' Создание контакта для перечисления прожиточного минимума
                     If _paymentReceiverInfo.TransferKind = TransferKindEnum.OtherPerson AndAlso
@@ -274,7 +274,7 @@ Partial Public Class DebtorForm
                         r.Setliving_wage_contact_idNull()
                     Else
                         If _paymentReceiverInfo.TransferKind = TransferKindEnum.OtherPerson Then
-                            DBCommon.SetDbValue(r, "living_wage_contact_id", CType(_paymentReceiverInfo, PaymentReceiver).Id, DBCommon.DBTypeEnum.dbGuid)
+                            DBCommon.SetDbValue(r, "living_wage_contact_id", CType(_paymentReceiverInfo, PaymentReceiver).Id, DBCommon.DBTypeEnum.Guid)
                         End If
                     End If
 
@@ -282,12 +282,12 @@ Partial Public Class DebtorForm
 
 
                 Else
-                    DBCommon.SetDbValue(r, "category", cmbCategory.Text, DBCommon.DBTypeEnum.dbString)
-                    DBCommon.SetDbValue(r, "kpp", txtKPP.Text.Trim, DBCommon.DBTypeEnum.dbString)
-                    DBCommon.SetDbValue(r, "inn", txtINN.Text.Trim, DBCommon.DBTypeEnum.dbString)
-                    DBCommon.SetDbValue(r, "ogrn", txtOgrn.Text.Trim, DBCommon.DBTypeEnum.dbString)
-                    DBCommon.SetDbValue(r, "name", txtName.Text.Trim, DBCommon.DBTypeEnum.dbString)
-                    DBCommon.SetDbValue(r, "fullname", txtFullName.Text.Trim, DBCommon.DBTypeEnum.dbString)
+                    DBCommon.SetDbValue(r, "category", cmbCategory.Text, DBCommon.DBTypeEnum.String)
+                    DBCommon.SetDbValue(r, "kpp", txtKPP.Text.Trim, DBCommon.DBTypeEnum.String)
+                    DBCommon.SetDbValue(r, "inn", txtINN.Text.Trim, DBCommon.DBTypeEnum.String)
+                    DBCommon.SetDbValue(r, "ogrn", txtOgrn.Text.Trim, DBCommon.DBTypeEnum.String)
+                    DBCommon.SetDbValue(r, "name", txtName.Text.Trim, DBCommon.DBTypeEnum.String)
+                    DBCommon.SetDbValue(r, "fullname", txtFullName.Text.Trim, DBCommon.DBTypeEnum.String)
                     If rbTypeFizlico.Checked Then
                         DBCommon.SetDbValue(r, "manager_firstname", txtManagerFirstName.Text)
                         DBCommon.SetDbValue(r, "manager_lastname", txtManagerLastName.Text)
@@ -296,7 +296,7 @@ Partial Public Class DebtorForm
                         r.Setmanager_lastnameNull()
                     End If
                 End If
-                DBCommon.SetDbValue(r, "deregistred", cbDeregistered.Checked.ToString, DBCommon.DBTypeEnum.dbBool)
+                DBCommon.SetDbValue(r, "deregistred", cbDeregistered.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
 
                 ' The declension data is saved only when an id is set. The row takes that id only
                 ' if it has none, so an existing link is never replaced here.

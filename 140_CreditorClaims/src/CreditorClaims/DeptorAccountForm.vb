@@ -121,7 +121,7 @@ Public Class DeptorAccountForm
     ' загрузка значений строки счета в поля формы
     Private Sub loadRow()
 
-        _valueAccount = DBCommon.StringDBValue(_accountRow, "account", DBTypeEnum.NVARCHAR)
+        _valueAccount = DBCommon.StringDBValue(_accountRow, "account", DBTypeEnum.String)
         txtAccount.Text = _valueAccount
 
         If Not _accountRow.Isaccount_contact_idNull Then
@@ -131,13 +131,13 @@ Public Class DeptorAccountForm
             linkBanks.txtText.Text = _oldAccountContactName
         End If
 
-        txtClose_date.Text = DBCommon.StringDBValue(_accountRow, "close_date", DBTypeEnum.VARCHAR)
+        txtClose_date.Text = DBCommon.StringDBValue(_accountRow, "close_date", DBTypeEnum.String)
         chIs_close.Checked = DBCommon.BoolDBValue(_accountRow, "is_close")
-        txtNote.Text = DBCommon.StringDBValue(_accountRow, "account_note", DBTypeEnum.NVARCHAR)
+        txtNote.Text = DBCommon.StringDBValue(_accountRow, "account_note", DBTypeEnum.String)
         ' SelectedItem matches only list entries. Setting Text as well still shows a stored value
         ' that is not in the list.
-        cmbAccountType.SelectedItem = DBCommon.StringDBValue(_accountRow, "account_form", DBTypeEnum.NVARCHAR)
-        cmbAccountType.Text = DBCommon.StringDBValue(_accountRow, "account_form", DBTypeEnum.NVARCHAR)
+        cmbAccountType.SelectedItem = DBCommon.StringDBValue(_accountRow, "account_form", DBTypeEnum.String)
+        cmbAccountType.Text = DBCommon.StringDBValue(_accountRow, "account_form", DBTypeEnum.String)
 
         ' Если нет назначения счета, то выбираем без назначения, иначе проверяем по типу
         If _accountRow.Isaccount_typeNull Then
@@ -235,19 +235,19 @@ Public Class DeptorAccountForm
                 ' with the existing main, deposit or mortgage row below see the new number and
                 ' bank. If the user later answers No, these field values stay in the row and only
                 ' the purpose is left untouched.
-                SetDbValue(_accountRow, "deptor_id", Util.FormatGuid(_deptorId), DBTypeEnum.GUID)
-                SetDbValue(_accountRow, "account", txtAccount.Text, DBTypeEnum.NVARCHAR)
-                SetDbValue(_accountRow, "account_contact_id", Util.FormatGuid(CType(linkBanks.Tag, Guid)), DBTypeEnum.GUID)
-                SetDbValue(_accountRow, "bank_fullname", linkBanks.txtText.Text, DBTypeEnum.NVARCHAR)
-                SetDbValue(_accountRow, "is_close", chIs_close.Checked.ToString, DBTypeEnum.BOOLEAN)
+                SetDbValue(_accountRow, "deptor_id", Util.FormatGuid(_deptorId), DBTypeEnum.Guid)
+                SetDbValue(_accountRow, "account", txtAccount.Text, DBTypeEnum.String)
+                SetDbValue(_accountRow, "account_contact_id", Util.FormatGuid(CType(linkBanks.Tag, Guid)), DBTypeEnum.Guid)
+                SetDbValue(_accountRow, "bank_fullname", linkBanks.txtText.Text, DBTypeEnum.String)
+                SetDbValue(_accountRow, "is_close", chIs_close.Checked.ToString, DBTypeEnum.Boolean)
 
-                SetDbValue(_accountRow, "account_note", txtNote.Text, DBTypeEnum.NVARCHAR)
-                SetDbValue(_accountRow, "account_form", IIf(cmbAccountType.SelectedItem IsNot Nothing, cmbAccountType.SelectedItem, cmbAccountType.Text), DBTypeEnum.NVARCHAR)
+                SetDbValue(_accountRow, "account_note", txtNote.Text, DBTypeEnum.String)
+                SetDbValue(_accountRow, "account_form", IIf(cmbAccountType.SelectedItem IsNot Nothing, cmbAccountType.SelectedItem, cmbAccountType.Text), DBTypeEnum.String)
 
                 If chIs_close.Checked Then
-                    SetDbValue(_accountRow, "close_date", txtClose_date.Text, DBTypeEnum.VARCHAR)
+                    SetDbValue(_accountRow, "close_date", txtClose_date.Text, DBTypeEnum.String)
                 Else
-                    SetDbValue(_accountRow, "close_date", System.DBNull.Value.ToString, DBTypeEnum.VARCHAR)
+                    SetDbValue(_accountRow, "close_date", System.DBNull.Value.ToString, DBTypeEnum.String)
                 End If
 
                 ' проверяем установку значения по умолчанию для основного счета:

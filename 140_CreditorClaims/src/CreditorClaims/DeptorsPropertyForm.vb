@@ -53,7 +53,7 @@ Namespace CreditorClaims
                 m_Row = DeptorsPropertyBO.NewDeptorsPropertyRow(m_DS)
                 m_Row.PropNumber = num
                 With m_DS.DeptorsProperty()
-                    SetDbValue(m_Row, "manproc_id", FormatGuid(manprocID), DBTypeEnum.GUIDEnum)
+                    SetDbValue(m_Row, "manproc_id", FormatGuid(manprocID), DBTypeEnum.Guid)
                     .AddDeptorsPropertyRow(m_Row)
                 End With
             End If
@@ -104,14 +104,14 @@ Namespace CreditorClaims
         Private Sub ShowProps()
             With m_DS.DeptorsProperty()
 
-                txtNumber.Text = StringDBValue(m_Row, "PropNumber", DBTypeEnum.IntegerEnum)
-                txtName.Text = StringDBValue(m_Row, "PropName", DBTypeEnum.StringEnum)
-                txtPriceBalance.Text = StringDBValue(m_Row, "PropPriceBalance", DBTypeEnum.CurrencyEnum)
-                txtPricePermanent.Text = StringDBValue(m_Row, "PropPricePermanent", DBTypeEnum.CurrencyEnum)
-                txtPriceEstimation.Text = StringDBValue(m_Row, "PropPriceEstimation", DBTypeEnum.CurrencyEnum)
+                txtNumber.Text = StringDBValue(m_Row, "PropNumber", DBTypeEnum.Integer)
+                txtName.Text = StringDBValue(m_Row, "PropName", DBTypeEnum.String)
+                txtPriceBalance.Text = StringDBValue(m_Row, "PropPriceBalance", DBTypeEnum.Currency)
+                txtPricePermanent.Text = StringDBValue(m_Row, "PropPricePermanent", DBTypeEnum.Currency)
+                txtPriceEstimation.Text = StringDBValue(m_Row, "PropPriceEstimation", DBTypeEnum.Currency)
 
-                txtOwner.Text = StringDBValue(m_Row, "PropOwner", DBTypeEnum.StringEnum)
-                txtNote.Text = StringDBValue(m_Row, "PropNote", DBTypeEnum.StringEnum)
+                txtOwner.Text = StringDBValue(m_Row, "PropOwner", DBTypeEnum.String)
+                txtNote.Text = StringDBValue(m_Row, "PropNote", DBTypeEnum.String)
 
             End With
             ' The title suffix is appended, so this must run only once. The analytics screen name
@@ -171,13 +171,13 @@ Namespace CreditorClaims
             ' The dataset holds a single row, always at index 0.
             m_Row = m_DS.DeptorsProperty(0)
             With m_DS.DeptorsProperty()
-                SetDbValue(m_Row, "PropNumber", txtNumber.Text, DBTypeEnum.IntegerEnum)
-                SetDbValue(m_Row, "PropName", txtName.Text, DBTypeEnum.StringEnum)
-                SetDbValue(m_Row, "PropOwner", txtOwner.Text, DBTypeEnum.StringEnum)
-                SetDbValue(m_Row, "PropNote", txtNote.Text, DBTypeEnum.StringEnum)
-                SetDbValue(m_Row, "PropPriceBalance", txtPriceBalance.Text, DBTypeEnum.DoubleEnum)
-                SetDbValue(m_Row, "PropPricePermanent", txtPricePermanent.Text, DBTypeEnum.DoubleEnum)
-                SetDbValue(m_Row, "PropPriceEstimation", txtPriceEstimation.Text, DBTypeEnum.DoubleEnum)
+                SetDbValue(m_Row, "PropNumber", txtNumber.Text, DBTypeEnum.Integer)
+                SetDbValue(m_Row, "PropName", txtName.Text, DBTypeEnum.String)
+                SetDbValue(m_Row, "PropOwner", txtOwner.Text, DBTypeEnum.String)
+                SetDbValue(m_Row, "PropNote", txtNote.Text, DBTypeEnum.String)
+                SetDbValue(m_Row, "PropPriceBalance", txtPriceBalance.Text, DBTypeEnum.Double)
+                SetDbValue(m_Row, "PropPricePermanent", txtPricePermanent.Text, DBTypeEnum.Double)
+                SetDbValue(m_Row, "PropPriceEstimation", txtPriceEstimation.Text, DBTypeEnum.Double)
             End With
             ' m_Id decides between update and insert. A newly created record keeps m_Id empty
             ' within this dialog.

@@ -221,15 +221,15 @@ Partial Class FormManagerProps
         manager = ManagerData.Manager(0)
 
         Text = "Свойства управляющего - " & _
-        StringUtils.FullName(DBCommon.StringDBValue(manager, "firstname", DBCommon.DBTypeEnum.StringType), _
-            DBCommon.StringDBValue(manager, "middlename", DBCommon.DBTypeEnum.StringType), _
-            DBCommon.StringDBValue(manager, "lastname", DBCommon.DBTypeEnum.StringType))
+        StringUtils.FullName(DBCommon.StringDBValue(manager, "firstname", DBCommon.DBTypeEnum.String), _
+            DBCommon.StringDBValue(manager, "middlename", DBCommon.DBTypeEnum.String), _
+            DBCommon.StringDBValue(manager, "lastname", DBCommon.DBTypeEnum.String))
 
-        tbLastName.Text = DBCommon.StringDBValue(manager, "lastname", DBCommon.DBTypeEnum.StringType)
+        tbLastName.Text = DBCommon.StringDBValue(manager, "lastname", DBCommon.DBTypeEnum.String)
 
-        tbFirstName.Text = DBCommon.StringDBValue(manager, "firstname", DBCommon.DBTypeEnum.StringType)
+        tbFirstName.Text = DBCommon.StringDBValue(manager, "firstname", DBCommon.DBTypeEnum.String)
 
-        tbMiddleName.Text = DBCommon.StringDBValue(manager, "middlename", DBCommon.DBTypeEnum.StringType)
+        tbMiddleName.Text = DBCommon.StringDBValue(manager, "middlename", DBCommon.DBTypeEnum.String)
 
         ' True maps to index 0 and False to index 1. The declension check treats the "Мужской"
         ' item as True.
@@ -239,22 +239,22 @@ Partial Class FormManagerProps
             cmbManagerGender.SelectedIndex = 1
         End If
 
-        tbPhone.Text = DBCommon.StringDBValue(manager, "phone", DBCommon.DBTypeEnum.StringType)
+        tbPhone.Text = DBCommon.StringDBValue(manager, "phone", DBCommon.DBTypeEnum.String)
 
-        tbCell.Text = DBCommon.StringDBValue(manager, "celphone", DBCommon.DBTypeEnum.StringType)
+        tbCell.Text = DBCommon.StringDBValue(manager, "celphone", DBCommon.DBTypeEnum.String)
 
-        tbFax.Text = DBCommon.StringDBValue(manager, "fax", DBCommon.DBTypeEnum.StringType)
+        tbFax.Text = DBCommon.StringDBValue(manager, "fax", DBCommon.DBTypeEnum.String)
 
-        tbEmail.Text = DBCommon.StringDBValue(manager, "email", DBCommon.DBTypeEnum.StringType)
+        tbEmail.Text = DBCommon.StringDBValue(manager, "email", DBCommon.DBTypeEnum.String)
 
         Me.LoadSroInfo(manager)
-        tbLegalRegion.Text = DBCommon.StringDBValue(manager, "a_region", DBCommon.DBTypeEnum.StringType)
+        tbLegalRegion.Text = DBCommon.StringDBValue(manager, "a_region", DBCommon.DBTypeEnum.String)
 
-        tbLegalIndex.Text = DBCommon.StringDBValue(manager, "a_index", DBCommon.DBTypeEnum.StringType)
+        tbLegalIndex.Text = DBCommon.StringDBValue(manager, "a_index", DBCommon.DBTypeEnum.String)
 
-        tbLegalCity.Text = DBCommon.StringDBValue(manager, "a_city", DBCommon.DBTypeEnum.StringType)
+        tbLegalCity.Text = DBCommon.StringDBValue(manager, "a_city", DBCommon.DBTypeEnum.String)
 
-        tbLegalAddress.Text = DBCommon.StringDBValue(manager, "a_address", DBCommon.DBTypeEnum.StringType)
+        tbLegalAddress.Text = DBCommon.StringDBValue(manager, "a_address", DBCommon.DBTypeEnum.String)
 
         Dim passportDate As DateTime? = Nothing
 
@@ -285,17 +285,17 @@ Partial Class FormManagerProps
 
         linkPassportInfo.Passport = passportInfo
 
-        tbHomeRegion.Text = DBCommon.StringDBValue(manager, "h_region", DBCommon.DBTypeEnum.StringType)
+        tbHomeRegion.Text = DBCommon.StringDBValue(manager, "h_region", DBCommon.DBTypeEnum.String)
 
-        tbHomeIndex.Text = DBCommon.StringDBValue(manager, "h_index", DBCommon.DBTypeEnum.StringType)
+        tbHomeIndex.Text = DBCommon.StringDBValue(manager, "h_index", DBCommon.DBTypeEnum.String)
 
-        tbHomeCity.Text = DBCommon.StringDBValue(manager, "h_city", DBCommon.DBTypeEnum.StringType)
+        tbHomeCity.Text = DBCommon.StringDBValue(manager, "h_city", DBCommon.DBTypeEnum.String)
 
-        tbHomeAddress.Text = DBCommon.StringDBValue(manager, "h_address", DBCommon.DBTypeEnum.StringType)
+        tbHomeAddress.Text = DBCommon.StringDBValue(manager, "h_address", DBCommon.DBTypeEnum.String)
 
-        Dim ensurenceName As String = DBCommon.StringDBValue(manager, "ensurence_name", DBCommon.DBTypeEnum.StringType)
-        Dim ensurence_number As String = DBCommon.StringDBValue(manager, "ensurence_number", DBCommon.DBTypeEnum.StringType)
-        Dim insurance_json As String = DBCommon.StringDBValue(manager, "insurance_json", DBCommon.DBTypeEnum.StringType)
+        Dim ensurenceName As String = DBCommon.StringDBValue(manager, "ensurence_name", DBCommon.DBTypeEnum.String)
+        Dim ensurence_number As String = DBCommon.StringDBValue(manager, "ensurence_number", DBCommon.DBTypeEnum.String)
+        Dim insurance_json As String = DBCommon.StringDBValue(manager, "insurance_json", DBCommon.DBTypeEnum.String)
 
         ' The separate name and number fields take precedence. The JSON list is read only when
         ' both are empty, and an empty list "[]" counts as no contract.
@@ -322,68 +322,68 @@ Partial Class FormManagerProps
         End If
 
         ttPopupHelp.SetToolTip(linkOpenInsurance, linkOpenInsurance.Text)
-        Dim accountPropJson As String = DBCommon.StringDBValue(manager, "bank_account_properties_json", DBCommon.DBTypeEnum.StringType)
+        Dim accountPropJson As String = DBCommon.StringDBValue(manager, "bank_account_properties_json", DBCommon.DBTypeEnum.String)
         lnkOpenManagerAccount.Text = ManagerAccountHelper.GetDisplayTextForManagerBankAccount(accountPropJson)
         ttPopupHelp.SetToolTip(lnkOpenManagerAccount, lnkOpenManagerAccount.Text)
 
-        tbDiplomaNumber.Text = DBCommon.StringDBValue(manager, "diploma_number", DBCommon.DBTypeEnum.StringType)
+        tbDiplomaNumber.Text = DBCommon.StringDBValue(manager, "diploma_number", DBCommon.DBTypeEnum.String)
 
-        tbInn.Text = DBCommon.StringDBValue(manager, "inn", DBCommon.DBTypeEnum.StringType)
+        tbInn.Text = DBCommon.StringDBValue(manager, "inn", DBCommon.DBTypeEnum.String)
 
-        tbSnils.Text = DBCommon.StringDBValue(manager, "snils", DBCommon.DBTypeEnum.StringType)
+        tbSnils.Text = DBCommon.StringDBValue(manager, "snils", DBCommon.DBTypeEnum.String)
 
 
-        tBoxAnltkslogin.Text = DBCommon.StringDBValue(manager, "analitics_login", DBCommon.DBTypeEnum.StringType)
+        tBoxAnltkslogin.Text = DBCommon.StringDBValue(manager, "analitics_login", DBCommon.DBTypeEnum.String)
         ' NULL or empty stored values are shown as empty without calling DecriptString. Other
         ' values are decrypted for display.
         If manager.Isanalitics_pswdNull OrElse String.IsNullOrEmpty(manager.analitics_pswd) Then
             tBoxAnltksPass.Text = String.Empty
         Else
-            tBoxAnltksPass.Text = Util.DecriptString(DBCommon.StringDBValue(manager, "analitics_pswd", DBCommon.DBTypeEnum.StringType))
+            tBoxAnltksPass.Text = Util.DecriptString(DBCommon.StringDBValue(manager, "analitics_pswd", DBCommon.DBTypeEnum.String))
         End If
 
-        tBoxArbitrLogin.Text = DBCommon.StringDBValue(manager, "arbitr_login", DBCommon.DBTypeEnum.StringType)
+        tBoxArbitrLogin.Text = DBCommon.StringDBValue(manager, "arbitr_login", DBCommon.DBTypeEnum.String)
 
         If manager.Isarbitr_passNull OrElse String.IsNullOrEmpty(manager.arbitr_pass) Then
             tBoxArbitrPass.Text = String.Empty
         Else
-            tBoxArbitrPass.Text = Util.DecriptString(DBCommon.StringDBValue(manager, "arbitr_pass", DBCommon.DBTypeEnum.StringType))
+            tBoxArbitrPass.Text = Util.DecriptString(DBCommon.StringDBValue(manager, "arbitr_pass", DBCommon.DBTypeEnum.String))
         End If
 
-        tBoxElrolorLogin.Text = DBCommon.StringDBValue(manager, "elrolor_login", DBCommon.DBTypeEnum.StringType)
+        tBoxElrolorLogin.Text = DBCommon.StringDBValue(manager, "elrolor_login", DBCommon.DBTypeEnum.String)
 
         If manager.Isefir_pswdNull OrElse String.IsNullOrEmpty(manager.elrolor_pswd) Then
             tBoxElrolorPass.Text = String.Empty
         Else
-            tBoxElrolorPass.Text = Util.DecriptString(DBCommon.StringDBValue(manager, "elrolor_pswd", DBCommon.DBTypeEnum.StringType))
+            tBoxElrolorPass.Text = Util.DecriptString(DBCommon.StringDBValue(manager, "elrolor_pswd", DBCommon.DBTypeEnum.String))
         End If
 
-        tBoxRussianPostLogin.Text = DBCommon.StringDBValue(manager, "russian_post_login", DBCommon.DBTypeEnum.StringType)
+        tBoxRussianPostLogin.Text = DBCommon.StringDBValue(manager, "russian_post_login", DBCommon.DBTypeEnum.String)
         'Что-бы при сохранении двойное шифрование не произошло
-        tBoxRussianPostPass.Text = If(DBCommon.StringDBValue(manager, "russian_post_password", DBCommon.DBTypeEnum.StringType) <> String.Empty, Util.DecriptString(DBCommon.StringDBValue(manager, "russian_post_password", DBCommon.DBTypeEnum.StringType)), DBCommon.StringDBValue(manager, "russian_post_password", DBCommon.DBTypeEnum.StringType))
+        tBoxRussianPostPass.Text = If(DBCommon.StringDBValue(manager, "russian_post_password", DBCommon.DBTypeEnum.String) <> String.Empty, Util.DecriptString(DBCommon.StringDBValue(manager, "russian_post_password", DBCommon.DBTypeEnum.String)), DBCommon.StringDBValue(manager, "russian_post_password", DBCommon.DBTypeEnum.String))
         'Что-бы при сохранении двойное шифрование не произошло
-        tBoxRussianPostToken.Text = If(DBCommon.StringDBValue(manager, "russian_post_token", DBCommon.DBTypeEnum.StringType) <> String.Empty, Util.DecriptString(DBCommon.StringDBValue(manager, "russian_post_token", DBCommon.DBTypeEnum.StringType)), DBCommon.StringDBValue(manager, "russian_post_token", DBCommon.DBTypeEnum.StringType))
+        tBoxRussianPostToken.Text = If(DBCommon.StringDBValue(manager, "russian_post_token", DBCommon.DBTypeEnum.String) <> String.Empty, Util.DecriptString(DBCommon.StringDBValue(manager, "russian_post_token", DBCommon.DBTypeEnum.String)), DBCommon.StringDBValue(manager, "russian_post_token", DBCommon.DBTypeEnum.String))
 
         If Not manager.Isrsit_loginNull Then
             If manager.rsit_login.StartsWith(CStr(rbManager.Tag)) OrElse manager.rsit_login.StartsWith(CStr(rbCustomer.Tag)) Then
                 ' This drops the first five characters, so it relies on each radio button tag
                 ' being exactly five characters long. A login with neither prefix is shown whole,
                 ' and neither radio button is changed.
-                tbRsitLogin.Text = DirectCast(DBCommon.StringDBValue(manager, "rsit_login", DBCommon.DBTypeEnum.StringType), String).Substring(5)
+                tbRsitLogin.Text = DirectCast(DBCommon.StringDBValue(manager, "rsit_login", DBCommon.DBTypeEnum.String), String).Substring(5)
                 rbManager.Checked = manager.rsit_login.StartsWith(CStr(rbManager.Tag))
                 rbCustomer.Checked = manager.rsit_login.StartsWith(CStr(rbCustomer.Tag))
             Else
-                tbRsitLogin.Text = DBCommon.StringDBValue(manager, "rsit_login", DBCommon.DBTypeEnum.StringType)
+                tbRsitLogin.Text = DBCommon.StringDBValue(manager, "rsit_login", DBCommon.DBTypeEnum.String)
             End If
         End If
 
         If manager.Isrsit_passwordNull OrElse String.IsNullOrEmpty(manager.rsit_password) Then
             tbRsitPassword.Text = String.Empty
         Else
-            tbRsitPassword.Text = Util.DecriptString(DBCommon.StringDBValue(manager, "rsit_password", DBCommon.DBTypeEnum.StringType))
+            tbRsitPassword.Text = Util.DecriptString(DBCommon.StringDBValue(manager, "rsit_password", DBCommon.DBTypeEnum.String))
         End If
 
-        tbManagerElrolorRegNum.Text = DBCommon.StringDBValue(manager, "elrolor_regnum", DBCommon.DBTypeEnum.StringType)
+        tbManagerElrolorRegNum.Text = DBCommon.StringDBValue(manager, "elrolor_regnum", DBCommon.DBTypeEnum.String)
 
         If Not manager.Iscorresp_address_jsonNull Then
             Dim address = New AddressModel(manager.corresp_address_json)

@@ -62,28 +62,28 @@ Namespace CreditorClaims
 				manager = ManagerData.Manager(0)
 
 				If cmbManagerGender.SelectedIndex = 0 Then
-					SetDbValue(manager, "sex", "True", DBTypeEnum.Bool)
+					SetDbValue(manager, "sex", "True", DBTypeEnum.Boolean)
 				End If
 				If cmbManagerGender.SelectedIndex = 1 Then
-					SetDbValue(manager, "sex", "False", DBTypeEnum.Bool)
+					SetDbValue(manager, "sex", "False", DBTypeEnum.Boolean)
 				End If
 
-				SetDbValue(manager, "phone", tbPhone.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "celphone", tbCell.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "fax", tbFax.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "email", tbEmail.Text, DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "phone", tbPhone.Text, DBTypeEnum.String)
+				SetDbValue(manager, "celphone", tbCell.Text, DBTypeEnum.String)
+				SetDbValue(manager, "fax", tbFax.Text, DBTypeEnum.String)
+				SetDbValue(manager, "email", tbEmail.Text, DBTypeEnum.String)
 				SaveSroInfo(manager)
-				SetDbValue(manager, "a_region", tbLegalRegion.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "a_index", tbLegalIndex.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "a_city", tbLegalCity.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "a_address", tbLegalAddress.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "passport_series", linkPassportInfo.Passport.Serial, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "passport_number", linkPassportInfo.Passport.Number, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "passport_given", linkPassportInfo.Passport.GivenBy, DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "a_region", tbLegalRegion.Text, DBTypeEnum.String)
+				SetDbValue(manager, "a_index", tbLegalIndex.Text, DBTypeEnum.String)
+				SetDbValue(manager, "a_city", tbLegalCity.Text, DBTypeEnum.String)
+				SetDbValue(manager, "a_address", tbLegalAddress.Text, DBTypeEnum.String)
+				SetDbValue(manager, "passport_series", linkPassportInfo.Passport.Serial, DBTypeEnum.String)
+				SetDbValue(manager, "passport_number", linkPassportInfo.Passport.Number, DBTypeEnum.String)
+				SetDbValue(manager, "passport_given", linkPassportInfo.Passport.GivenBy, DBTypeEnum.String)
 				' A code made only of dashes or blanks, such as an empty masked "-", is stored as
 				' Nothing rather than as the dashes.
 				Dim passportCode As String = If(String.IsNullOrWhiteSpace(linkPassportInfo.Passport.GivenCode?.Replace("-", "")), Nothing, linkPassportInfo.Passport.GivenCode)
-				SetDbValue(manager, "passport_code", passportCode, DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "passport_code", passportCode, DBTypeEnum.String)
 				If linkPassportInfo.Passport.GivenDate IsNot Nothing Then
 					SetDbValue(manager, "passport_date", linkPassportInfo.Passport.GivenDate.Value, DBTypeEnum.[Date])
 				Else
@@ -99,45 +99,45 @@ Namespace CreditorClaims
 				End If
 
 
-				SetDbValue(manager, "h_region", tbHomeRegion.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "h_index", tbHomeIndex.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "h_city", tbHomeCity.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "h_address", tbHomeAddress.Text, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "diploma_number", tbDiplomaNumber.Text, DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "h_region", tbHomeRegion.Text, DBTypeEnum.String)
+				SetDbValue(manager, "h_index", tbHomeIndex.Text, DBTypeEnum.String)
+				SetDbValue(manager, "h_city", tbHomeCity.Text, DBTypeEnum.String)
+				SetDbValue(manager, "h_address", tbHomeAddress.Text, DBTypeEnum.String)
+				SetDbValue(manager, "diploma_number", tbDiplomaNumber.Text, DBTypeEnum.String)
 				' The combo index is stored as the default post address, which is -1 when nothing
 				' is selected.
 				SetDbValue(manager, "default_post_address", CStr(cmbDefaultAddress.SelectedIndex), DBTypeEnum.[Integer])
-				SetDbValue(manager, "inn", tbInn.Text, DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "inn", tbInn.Text, DBTypeEnum.String)
 				' A SNILS that fails validation is stored as an empty string, not kept as typed.
 				If Validation.ValidationContext.ValidateSNILS(tbSnils.Text) Then
-					SetDbValue(manager, "snils", tbSnils.Text, DBTypeEnum.StringNoQuote)
+					SetDbValue(manager, "snils", tbSnils.Text, DBTypeEnum.String)
 				Else
-					SetDbValue(manager, "snils", String.Empty, DBTypeEnum.StringNoQuote)
+					SetDbValue(manager, "snils", String.Empty, DBTypeEnum.String)
 				End If
 
-				SetDbValue(manager, "russian_post_login", tBoxRussianPostLogin.Text.Trim(), DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "russian_post_login", tBoxRussianPostLogin.Text.Trim(), DBTypeEnum.String)
 				' The Russian Post password and token are encrypted only when they are non-blank
 				' after trimming, so a blank field stores an empty value. The other passwords
 				' below are encrypted as typed, without trimming, even when empty.
-				SetDbValue(manager, "russian_post_password", If(tBoxRussianPostPass.Text.Trim() <> String.Empty, Util.EncriptString(tBoxRussianPostPass.Text.Trim()), tBoxRussianPostPass.Text.Trim()), DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "russian_post_token", If(tBoxRussianPostToken.Text.Trim() <> String.Empty, Util.EncriptString(tBoxRussianPostToken.Text.Trim()), tBoxRussianPostToken.Text.Trim()), DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "elrolor_login", tBoxElrolorLogin.Text.Trim(), DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "russian_post_password", If(tBoxRussianPostPass.Text.Trim() <> String.Empty, Util.EncriptString(tBoxRussianPostPass.Text.Trim()), tBoxRussianPostPass.Text.Trim()), DBTypeEnum.String)
+				SetDbValue(manager, "russian_post_token", If(tBoxRussianPostToken.Text.Trim() <> String.Empty, Util.EncriptString(tBoxRussianPostToken.Text.Trim()), tBoxRussianPostToken.Text.Trim()), DBTypeEnum.String)
+				SetDbValue(manager, "elrolor_login", tBoxElrolorLogin.Text.Trim(), DBTypeEnum.String)
 				Dim elrolorPass = Util.EncriptString(tBoxElrolorPass.Text)
-				SetDbValue(manager, "elrolor_pswd", elrolorPass, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "filestorage", FileStorageBO.GenerateManagerRootFolderName(manager), DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "analitics_login", tBoxAnltkslogin.Text.Trim(), DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "elrolor_pswd", elrolorPass, DBTypeEnum.String)
+				SetDbValue(manager, "filestorage", FileStorageBO.GenerateManagerRootFolderName(manager), DBTypeEnum.String)
+				SetDbValue(manager, "analitics_login", tBoxAnltkslogin.Text.Trim(), DBTypeEnum.String)
 				Dim anltksPass = Util.EncriptString(tBoxAnltksPass.Text)
-				SetDbValue(manager, "analitics_pswd", anltksPass, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "arbitr_login", tBoxArbitrLogin.Text.Trim(), DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "analitics_pswd", anltksPass, DBTypeEnum.String)
+				SetDbValue(manager, "arbitr_login", tBoxArbitrLogin.Text.Trim(), DBTypeEnum.String)
 				Dim arbitrPass = Util.EncriptString(tBoxArbitrPass.Text)
-				SetDbValue(manager, "arbitr_pass", arbitrPass, DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "arbitr_pass", arbitrPass, DBTypeEnum.String)
 				Dim rsitLogin As String
 				' The Tag of the checked radio button is prepended to the trimmed login text.
 				rsitLogin = CStr(IIf(rbCustomer.Checked, rbCustomer.Tag, rbManager.Tag)) & tbRsitLogin.Text.Trim()
-				SetDbValue(manager, "rsit_login", rsitLogin, DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "rsit_login", rsitLogin, DBTypeEnum.String)
 				Dim rsitPass = Util.EncriptString(tbRsitPassword.Text)
-				SetDbValue(manager, "rsit_password", rsitPass, DBTypeEnum.StringNoQuote)
-				SetDbValue(manager, "elrolor_regnum", tbManagerElrolorRegNum.Text, DBTypeEnum.StringNoQuote)
+				SetDbValue(manager, "rsit_password", rsitPass, DBTypeEnum.String)
+				SetDbValue(manager, "elrolor_regnum", tbManagerElrolorRegNum.Text, DBTypeEnum.String)
 
 				' Times are stored as short time strings formatted in the current culture.
 				manager.reception_time_begin = dtpReceptionTimeBegin.Value.ToShortTimeString()
@@ -554,8 +554,8 @@ Namespace CreditorClaims
 						fulladr &= "..."
 					End If
 
-					SetDbValue(Me.ManagerData.Manager(0), "corresp_address_json", frmAdr.AddressModelString, DBTypeEnum.StringNoQuote)
-					SetDbValue(Me.ManagerData.Manager(0), "c_address", addressModel.полныйАдрес, DBTypeEnum.StringNoQuote)
+					SetDbValue(Me.ManagerData.Manager(0), "corresp_address_json", frmAdr.AddressModelString, DBTypeEnum.String)
+					SetDbValue(Me.ManagerData.Manager(0), "c_address", addressModel.полныйАдрес, DBTypeEnum.String)
 					Me.linkCorAddress.Text = fulladr
 				Catch ex As Exception
 					Throw New Exception("Ошибка при сохранении адреса для направлении корреспонденции")

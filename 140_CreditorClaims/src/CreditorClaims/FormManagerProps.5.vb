@@ -140,7 +140,7 @@ Partial Public Class FormManagerProps
         ' This edits row 0 of ManagerData directly. Changes reach the database at once through the
         ' Update call below, not when this form's OK is pressed.
         Dim row = ManagerData.Manager(0)
-        Dim insurance = DBCommon.StringDBValue(row, "insurance_json", DBCommon.DBTypeEnum.dbString)
+        Dim insurance = DBCommon.StringDBValue(row, "insurance_json", DBCommon.DBTypeEnum.String)
 
         ' The empty-insurance flag comes from the link caption. This literal must stay identical
         ' to the placeholder text set below.
@@ -150,9 +150,9 @@ Partial Public Class FormManagerProps
             CommonInsurance.IsNullOrEmptyInsurance = False
         End If
 
-        Dim form As New GARTARO.Data.CS.Managers.Insurance.Forms.FormInsuranceMain(insurance, DBCommon.StringDBValue(row, "ensurence_name", DBCommon.DBTypeEnum.dbString), DBCommon.StringDBValue(row, "ensurence_number", DBCommon.DBTypeEnum.dbString))
+        Dim form As New GARTARO.Data.CS.Managers.Insurance.Forms.FormInsuranceMain(insurance, DBCommon.StringDBValue(row, "ensurence_name", DBCommon.DBTypeEnum.String), DBCommon.StringDBValue(row, "ensurence_number", DBCommon.DBTypeEnum.String))
         If form.ShowDialog = DialogResult.OK Then
-            DBCommon.SetDbValue(row, "insurance_json", CommonInsurance.GetJson, DBCommon.DBTypeEnum.dbString)
+            DBCommon.SetDbValue(row, "insurance_json", CommonInsurance.GetJson, DBCommon.DBTypeEnum.String)
 
             ' An empty JSON array means no contracts, so the placeholder caption is restored.
             If CommonInsurance.GetJson = $"[]" Then
@@ -174,10 +174,10 @@ Partial Public Class FormManagerProps
             ' After the JSON is saved, the separate name and number columns are blanked, so
             ' insurance data lives only in insurance_json. The blanking runs only when either
             ' column still holds text.
-            If (Not String.IsNullOrEmpty(DBCommon.StringDBValue(row, "ensurence_name", DBCommon.DBTypeEnum.dbString)) Or _
-                Not String.IsNullOrEmpty(DBCommon.StringDBValue(row, "ensurence_number", DBCommon.DBTypeEnum.dbString))) Then
-                DBCommon.SetDbValue(row, "ensurence_name", String.Empty, DBCommon.DBTypeEnum.dbString)
-                DBCommon.SetDbValue(row, "ensurence_number", String.Empty, DBCommon.DBTypeEnum.dbString)
+            If (Not String.IsNullOrEmpty(DBCommon.StringDBValue(row, "ensurence_name", DBCommon.DBTypeEnum.String)) Or _
+                Not String.IsNullOrEmpty(DBCommon.StringDBValue(row, "ensurence_number", DBCommon.DBTypeEnum.String))) Then
+                DBCommon.SetDbValue(row, "ensurence_name", String.Empty, DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(row, "ensurence_number", String.Empty, DBCommon.DBTypeEnum.String)
 
             End If
             BO.ManagerBO.Update(ManagerData)
@@ -454,11 +454,11 @@ Partial Public Class FormManagerProps
     End Function
 
     Private Sub LoadSroInfo(ByVal row As ManagerDS.ManagerRow)
-        tbShortSRO.Text = DBCommon.StringDBValue(row, "shortsro", DBCommon.DBTypeEnum.dbString)
-        tbMemberOf.Text = DBCommon.StringDBValue(row, "memberof", DBCommon.DBTypeEnum.dbString)
-        tbSROInn.Text = DBCommon.StringDBValue(row, "sro_inn", DBCommon.DBTypeEnum.dbString)
-        tbSROOgrn.Text = DBCommon.StringDBValue(row, "sro_ogrn", DBCommon.DBTypeEnum.dbString)
-        tbMemberNo.Text = DBCommon.StringDBValue(row, "member_no", DBCommon.DBTypeEnum.dbString)
+        tbShortSRO.Text = DBCommon.StringDBValue(row, "shortsro", DBCommon.DBTypeEnum.String)
+        tbMemberOf.Text = DBCommon.StringDBValue(row, "memberof", DBCommon.DBTypeEnum.String)
+        tbSROInn.Text = DBCommon.StringDBValue(row, "sro_inn", DBCommon.DBTypeEnum.String)
+        tbSROOgrn.Text = DBCommon.StringDBValue(row, "sro_ogrn", DBCommon.DBTypeEnum.String)
+        tbMemberNo.Text = DBCommon.StringDBValue(row, "member_no", DBCommon.DBTypeEnum.String)
         ' A missing address and an empty full address show the same prompt. The tooltip gets the
         ' raw address, which is empty in the second case.
         If Not row.Issro_address_jsonNull() Then

@@ -51,7 +51,7 @@ Namespace CreditorClaims
                 ByVal columnHeaderText As String, _
                 ByVal mapingName As String, _
                 ByVal columnTextWidth As Integer, _
-                Optional ByVal DBDataType As OBVEVO.Data.DBCommon.DBTypeEnum = OBVEVO.Data.DBCommon.DBTypeEnum.ftString _
+                Optional ByVal DBDataType As OBVEVO.Data.DBCommon.DBTypeEnum = OBVEVO.Data.DBCommon.DBTypeEnum.String _
                 ) As GridTextColumn
             Dim TextBoxAlignment As HorizontalAlignment
             Dim res As GridTextColumn = New GridTextColumn
@@ -60,17 +60,17 @@ Namespace CreditorClaims
             ' type not listed, keeps an empty format and left alignment.
             If columnTextWidth > 0 Then
                 Select Case CType(DBDataType, OBVEVO.Data.DBCommon.DBTypeEnum)
-                    Case OBVEVO.Data.DBCommon.DBTypeEnum.ftDate
+                    Case OBVEVO.Data.DBCommon.DBTypeEnum.Date
                         FormatString = "d"
                         TextBoxAlignment = HorizontalAlignment.Center
-                    Case OBVEVO.Data.DBCommon.DBTypeEnum.ftInteger
+                    Case OBVEVO.Data.DBCommon.DBTypeEnum.Integer
                         FormatString = "n"
                         TextBoxAlignment = HorizontalAlignment.Right
-                    Case OBVEVO.Data.DBCommon.DBTypeEnum.ftCurrency
+                    Case OBVEVO.Data.DBCommon.DBTypeEnum.Currency
                         FormatString = "d"
                         TextBoxAlignment = HorizontalAlignment.Right
 
-                    Case OBVEVO.Data.DBCommon.DBTypeEnum.ftFloat
+                    Case OBVEVO.Data.DBCommon.DBTypeEnum.Double
                         FormatString = "g"
                         TextBoxAlignment = HorizontalAlignment.Right
                 End Select

@@ -17,17 +17,17 @@ Partial Public Class ItemEditForm
         comboGroups.SelectedIndex = GroupIds.IndexOf(ItemListRow.group_id)
 
         'номер определяем
-        txtItemNumber.Text = DBCommon.StringDBValue(ItemListRow, "item_number", DBCommon.DBTypeEnum.STRING)
+        txtItemNumber.Text = DBCommon.StringDBValue(ItemListRow, "item_number", DBCommon.DBTypeEnum.String)
 
-        txtInventoryNumber.Text = DBCommon.StringDBValue(ItemListRow, "inventory_number", DBCommon.DBTypeEnum.MEMO)
+        txtInventoryNumber.Text = DBCommon.StringDBValue(ItemListRow, "inventory_number", DBCommon.DBTypeEnum.String)
 
-        txtMadeYear.Text = DBCommon.StringDBValue(ItemListRow, "made_year", DBCommon.DBTypeEnum.INTEGER)
-        txtQuantity.Text = DBCommon.StringDBValue(ItemListRow, "quantity", DBCommon.DBTypeEnum.STRING)
-        cbQuantityUnit.Text = DBCommon.StringDBValue(ItemListRow, "valuta", DBCommon.DBTypeEnum.MEMO)
+        txtMadeYear.Text = DBCommon.StringDBValue(ItemListRow, "made_year", DBCommon.DBTypeEnum.Integer)
+        txtQuantity.Text = DBCommon.StringDBValue(ItemListRow, "quantity", DBCommon.DBTypeEnum.String)
+        cbQuantityUnit.Text = DBCommon.StringDBValue(ItemListRow, "valuta", DBCommon.DBTypeEnum.String)
 
-        txtPriceBalance.Text = DBCommon.StringDBValue(ItemListRow, "price_balance", DBCommon.DBTypeEnum.MONEY)
-        txtPricePermanent.Text = DBCommon.StringDBValue(ItemListRow, "price_permanent", DBCommon.DBTypeEnum.MONEY)
-        txtPriceEstimation.Text = DBCommon.StringDBValue(ItemListRow, "price_estimation", DBCommon.DBTypeEnum.MONEY)
+        txtPriceBalance.Text = DBCommon.StringDBValue(ItemListRow, "price_balance", DBCommon.DBTypeEnum.Currency)
+        txtPricePermanent.Text = DBCommon.StringDBValue(ItemListRow, "price_permanent", DBCommon.DBTypeEnum.Currency)
+        txtPriceEstimation.Text = DBCommon.StringDBValue(ItemListRow, "price_estimation", DBCommon.DBTypeEnum.Currency)
 
         cbItemSold.Checked = DBCommon.BoolDBValue(ItemListRow, "item_sold")
         If cbItemSold.Checked Then
@@ -38,10 +38,10 @@ Partial Public Class ItemEditForm
         ItemOwnedbyMortgagee.G(ItemListRow)
         cbExclude.Checked = DBCommon.BoolDBValue(ItemListRow, "item_exclude")
         cbItemDeposit.Checked = DBCommon.BoolDBValue(ItemListRow, "item_deposit")
-        txtComment.Text = DBCommon.StringDBValue(ItemListRow, "comment", DBCommon.DBTypeEnum.MEMO)
+        txtComment.Text = DBCommon.StringDBValue(ItemListRow, "comment", DBCommon.DBTypeEnum.String)
 
         cbIsWriteOff.Checked = DBCommon.BoolDBValue(ItemListRow, "is_write_off")
-        txtWriteOffReason.Text = DBCommon.StringDBValue(ItemListRow, "write_off_reason", DBCommon.DBTypeEnum.MEMO)
+        txtWriteOffReason.Text = DBCommon.StringDBValue(ItemListRow, "write_off_reason", DBCommon.DBTypeEnum.String)
         cbIsAvailable.Checked = DBCommon.BoolDBValue(ItemListRow, "is_available")
         cbAtBalance.Checked = DBCommon.BoolDBValue(ItemListRow, "at_balance")
 
@@ -50,8 +50,8 @@ Partial Public Class ItemEditForm
             ItemOwnedbyMortgagee.Visible = cbOwnedByMortgagee.Checked
             cbOwnedByMortgagee.Checked = DBCommon.BoolDBValue(ItemListRow, "owned_by_mortgagee")
             ItemOwnedbyMortgagee.OwnedByMortgagee = cbOwnedByMortgagee.Checked
-            ItemOwnedbyMortgagee.txtPriceOwned.Text = DBCommon.StringDBValue(ItemListRow, "owned_by_price", DBCommon.DBTypeEnum.MONEY)
-            ItemOwnedbyMortgagee.txtReasonOwned.Text = DBCommon.StringDBValue(ItemListRow, "owned_by_reason", DBCommon.DBTypeEnum.MEMO)
+            ItemOwnedbyMortgagee.txtPriceOwned.Text = DBCommon.StringDBValue(ItemListRow, "owned_by_price", DBCommon.DBTypeEnum.Currency)
+            ItemOwnedbyMortgagee.txtReasonOwned.Text = DBCommon.StringDBValue(ItemListRow, "owned_by_reason", DBCommon.DBTypeEnum.String)
         End If
 
         If Not ItemListRow.IsjsonNull Then
@@ -125,7 +125,7 @@ Partial Public Class ItemEditForm
         End If
 
         If _groupType >= 5 Then
-            txtSum.Text = DBCommon.StringDBValue(ItemListRow, "item_sum", DBCommon.DBTypeEnum.MONEY)
+            txtSum.Text = DBCommon.StringDBValue(ItemListRow, "item_sum", DBCommon.DBTypeEnum.Currency)
             If _groupType = 6 Then
                 comboType6Types.SelectedIndex = DBCommon.IntDBValue(ItemListRow, "type6", 0)
                 If (comboType6Types.SelectedIndex = 1) Then
@@ -133,10 +133,10 @@ Partial Public Class ItemEditForm
                     ' ends the loop and writes the stored value as free text.
                     For i As Integer = 0 To comboValuta.Items.Count
                         If i = 3 Then
-                            comboValuta.Text = DBCommon.StringDBValue(ItemListRow, "valuta", DBCommon.DBTypeEnum.MEMO)
+                            comboValuta.Text = DBCommon.StringDBValue(ItemListRow, "valuta", DBCommon.DBTypeEnum.String)
                             Exit For
                         End If
-                        If CStr(comboValuta.Items(i)) = (DBCommon.StringDBValue(ItemListRow, "valuta", DBCommon.DBTypeEnum.MEMO)) Then
+                        If CStr(comboValuta.Items(i)) = (DBCommon.StringDBValue(ItemListRow, "valuta", DBCommon.DBTypeEnum.String)) Then
                             comboValuta.SelectedIndex = i
                             Exit For
                         End If
@@ -157,7 +157,7 @@ Partial Public Class ItemEditForm
 
         ' The name is set after every group-change handler has run, because choosing a type 6
         ' group clears txtName.
-        txtName.Text = DBCommon.StringDBValue(ItemListRow, "name", DBCommon.DBTypeEnum.MEMO)
+        txtName.Text = DBCommon.StringDBValue(ItemListRow, "name", DBCommon.DBTypeEnum.String)
         Me.Text = "Параметры объекта — " & txtName.Text
         ' Continuing with a new record applies only when creating, not when a saved item is
         ' loaded.

@@ -57,7 +57,7 @@ Public Class ItemOwnedByMortgageeEditor
 
     Public Sub LoadFromRow(ByVal eEfrsbSetting As ItemListRow)
         txtPriceOwned.Text = StringDBValue(eEfrsbSetting, "owned_by_price", DBTypeEnum.Currency)
-        txtReasonOwned.Text = StringDBValue(eEfrsbSetting, "owned_by_reason", DBTypeEnum.Text)
+        txtReasonOwned.Text = StringDBValue(eEfrsbSetting, "owned_by_reason", DBTypeEnum.String)
     End Sub
 
 #End Region

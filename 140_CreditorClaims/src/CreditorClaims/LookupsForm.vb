@@ -467,10 +467,10 @@ Public Class LookupsForm
                         ' The row is added to its table before its fields are set through
                         ' SetDbValue.
                         ds.Suggestion.AddSuggestionRow(sa)
-                        OBVEVO.Data.DBCommon.SetDbValue(sa, "suggestion_text", newname, OBVEVO.Data.DBCommon.DBTypeEnum.C_DB_STRING)
+                        OBVEVO.Data.DBCommon.SetDbValue(sa, "suggestion_text", newname, OBVEVO.Data.DBCommon.DBTypeEnum.String)
                         ' custom = True is what lets SuggestionBO.IsCustom pass later, so only
                         ' rows made here can be edited or deleted.
-                        OBVEVO.Data.DBCommon.SetDbValue(sa, "custom", True, OBVEVO.Data.DBCommon.DBTypeEnum.C_DB_BOOLEAN)
+                        OBVEVO.Data.DBCommon.SetDbValue(sa, "custom", True, OBVEVO.Data.DBCommon.DBTypeEnum.Boolean)
 
                         OBVEVO.Data.SuggestionBO.Create(ds, Nothing)
                     ElseIf is_nonvoting Then
@@ -478,8 +478,8 @@ Public Class LookupsForm
                         Dim dr As OBVEVO.Data.CommitmentDS.CommitmentRow = OBVEVO.Data.BO.CommitmentBO.NewCommitmentRow(ds)
 
                         ds.Commitment.AddCommitmentRow(dr)
-                        OBVEVO.Data.DBCommon.SetDbValue(dr, "commitment_name", newname, OBVEVO.Data.DBCommon.DBTypeEnum.C_DB_STRING)
-                        OBVEVO.Data.DBCommon.SetDbValue(dr, "non_voting", NonVoting, OBVEVO.Data.DBCommon.DBTypeEnum.C_DB_BOOLEAN)
+                        OBVEVO.Data.DBCommon.SetDbValue(dr, "commitment_name", newname, OBVEVO.Data.DBCommon.DBTypeEnum.String)
+                        OBVEVO.Data.DBCommon.SetDbValue(dr, "non_voting", NonVoting, OBVEVO.Data.DBCommon.DBTypeEnum.Boolean)
 
                         OBVEVO.Data.BO.CommitmentBO.Create(ds, Nothing)
                     Else
@@ -512,16 +512,16 @@ Public Class LookupsForm
                         Dim ds As OBVEVO.Data.SuggestionDS = OBVEVO.Data.SuggestionBO.GetById(CType(obj, System.Guid))
                         Dim row As OBVEVO.Data.SuggestionDS.SuggestionRow = ds.Suggestion(0)
 
-                        OBVEVO.Data.DBCommon.SetDbValue(row, "suggestion_text", newname, OBVEVO.Data.DBCommon.DBTypeEnum.C_DB_STRING)
-                        OBVEVO.Data.DBCommon.SetDbValue(row, "custom", True, OBVEVO.Data.DBCommon.DBTypeEnum.C_DB_BOOLEAN)
+                        OBVEVO.Data.DBCommon.SetDbValue(row, "suggestion_text", newname, OBVEVO.Data.DBCommon.DBTypeEnum.String)
+                        OBVEVO.Data.DBCommon.SetDbValue(row, "custom", True, OBVEVO.Data.DBCommon.DBTypeEnum.Boolean)
                         OBVEVO.Data.SuggestionBO.Update(ds, Nothing)
                     ElseIf is_nonvoting Then
                         obj = ueInfoText.SelectedItems(0).Tag
                         Dim ds As OBVEVO.Data.CommitmentDS = OBVEVO.Data.BO.CommitmentBO.GetById(CType(obj, System.Guid))
                         Dim row As OBVEVO.Data.CommitmentDS.CommitmentRow = ds.Commitment(0)
 
-                        OBVEVO.Data.DBCommon.SetDbValue(row, "commitment_name", newname, OBVEVO.Data.DBCommon.DBTypeEnum.C_DB_STRING)
-                        OBVEVO.Data.DBCommon.SetDbValue(row, "non_voting", NonVoting, OBVEVO.Data.DBCommon.DBTypeEnum.C_DB_BOOLEAN)
+                        OBVEVO.Data.DBCommon.SetDbValue(row, "commitment_name", newname, OBVEVO.Data.DBCommon.DBTypeEnum.String)
+                        OBVEVO.Data.DBCommon.SetDbValue(row, "non_voting", NonVoting, OBVEVO.Data.DBCommon.DBTypeEnum.Boolean)
                         OBVEVO.Data.BO.CommitmentBO.Update(ds)
                     Else
                         If et = "G" Then

@@ -218,7 +218,7 @@ Namespace CreditorClaims
 
             ' сумма
             If Not agrRow.IssummNull() Then
-                description = description & ", сумма договора: " & DBCommon.StringDBValue(agrRow, "summ", DBCommon.DBTypeEnum.Money)
+                description = description & ", сумма договора: " & DBCommon.StringDBValue(agrRow, "summ", DBCommon.DBTypeEnum.Currency)
             End If
 
             If Not agrRow.IsnotesNull() AndAlso Not String.IsNullOrEmpty(agrRow.notes) Then

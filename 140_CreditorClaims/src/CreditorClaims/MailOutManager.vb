@@ -215,65 +215,65 @@ Public Class MailOutManager
 
         Dim MOutDS As MailOutDS = New MailOutDS
         MailOutRow = MailOutBO.NewMailOutRow(MOutDS)
-        DBCommon.SetDbValue(MailOutRow, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.DBCGuid)
-        DBCommon.SetDbValue(MailOutRow, "is_list", Boolean.FalseString, DBCommon.DBTypeEnum.DBCBool)
+        DBCommon.SetDbValue(MailOutRow, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(MailOutRow, "is_list", Boolean.FalseString, DBCommon.DBTypeEnum.Boolean)
         ' Only the date part of the send time is kept.
-        DBCommon.SetDbValue(MailOutRow, "send_date", Util.GetDate(sendDate.Date), DBCommon.DBTypeEnum.DBCDate)
+        DBCommon.SetDbValue(MailOutRow, "send_date", Util.GetDate(sendDate.Date), DBCommon.DBTypeEnum.Date)
         ' Nothing for a Date is DateTime.MinValue, which the caller keeps when no deadline
         ' applies, and that case is saved as null.
         If ValidDate <> Nothing Then
-            DBCommon.SetDbValue(MailOutRow, "response_waiting_date", Util.GetDate(ValidDate), DBCommon.DBTypeEnum.DBCDate)
+            DBCommon.SetDbValue(MailOutRow, "response_waiting_date", Util.GetDate(ValidDate), DBCommon.DBTypeEnum.Date)
         Else
-            DBCommon.SetDbValue(MailOutRow, "response_waiting_date", Nothing, DBCommon.DBTypeEnum.DBCDate)
+            DBCommon.SetDbValue(MailOutRow, "response_waiting_date", Nothing, DBCommon.DBTypeEnum.Date)
         End If
-        DBCommon.SetDbValue(MailOutRow, "mail_number", mailNumber, DBCommon.DBTypeEnum.DBCString)
-        DBCommon.SetDbValue(MailOutRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.DBCString)
-        DBCommon.SetDbValue(MailOutRow, "sender", senderName, DBCommon.DBTypeEnum.DBCString)
-        DBCommon.SetDbValue(MailOutRow, "sender_address", senderAddress, DBCommon.DBTypeEnum.DBCString)
+        DBCommon.SetDbValue(MailOutRow, "mail_number", mailNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(MailOutRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(MailOutRow, "sender", senderName, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(MailOutRow, "sender_address", senderAddress, DBCommon.DBTypeEnum.String)
 
         Dim MailOutputtypeenvelope As String = Settings.Instance.AMailRegistryTypeEnvelope
         If Not String.IsNullOrEmpty(MailOutputtypeenvelope) Then
-            DBCommon.SetDbValue(MailOutRow, "type_envelope", MailOutputtypeenvelope, DBCommon.DBTypeEnum.DBCString)
+            DBCommon.SetDbValue(MailOutRow, "type_envelope", MailOutputtypeenvelope, DBCommon.DBTypeEnum.String)
         End If
 
         TypeOfMO = 0
         ManagerCommandToRequestType(recipientTitle, TypeOfMO)
-        DBCommon.SetDbValue(MailOutRow, "type_request", CStr(TypeOfMO), DBCommon.DBTypeEnum.DBCInteger)
+        DBCommon.SetDbValue(MailOutRow, "type_request", CStr(TypeOfMO), DBCommon.DBTypeEnum.Integer)
 
         If isPacket Then
             ' When Instance returns True, packet letters are kept out of the report. Only this
             ' path passes spouseState to the report text, and it always passes False for the
             ' physical flag.
             If (Instance(TypeOfMO, recipientTitle, CInt(recipientKind))) Then
-                DBCommon.SetDbValue(MailOutRow, "include_report", Boolean.FalseString, DBCommon.DBTypeEnum.DBCBool)
+                DBCommon.SetDbValue(MailOutRow, "include_report", Boolean.FalseString, DBCommon.DBTypeEnum.Boolean)
             Else
-                DBCommon.SetDbValue(MailOutRow, "include_report", Boolean.TrueString, DBCommon.DBTypeEnum.DBCBool)
+                DBCommon.SetDbValue(MailOutRow, "include_report", Boolean.TrueString, DBCommon.DBTypeEnum.Boolean)
                 Dim Report As RequestDescriptionBuilder = New RequestDescriptionBuilder(procedureId, procedureId)
                 Dim ReportString As String = Report.BuildRequestText(CType(TypeOfMO, DBCommon.RequestTypeEnum), senderName, documentName, spouseState, sex, False)
-                DBCommon.SetDbValue(MailOutRow, "report_string", ReportString, DBCommon.DBTypeEnum.DBCString)
+                DBCommon.SetDbValue(MailOutRow, "report_string", ReportString, DBCommon.DBTypeEnum.String)
             End If
         Else
             ' An external number means no report entry, whatever the document or template.
             If useExternalNumber Then
-                DBCommon.SetDbValue(MailOutRow, "include_report", Boolean.FalseString, DBCommon.DBTypeEnum.DBCBool)
+                DBCommon.SetDbValue(MailOutRow, "include_report", Boolean.FalseString, DBCommon.DBTypeEnum.Boolean)
             Else
                 If documentName.Contains("Ходатайство") OrElse num.Contains(Util.ConvertGuidToLong(templateId)) Then
-                    DBCommon.SetDbValue(MailOutRow, "include_report", Boolean.FalseString, DBCommon.DBTypeEnum.DBCBool)
+                    DBCommon.SetDbValue(MailOutRow, "include_report", Boolean.FalseString, DBCommon.DBTypeEnum.Boolean)
                 Else
                     Dim Report As RequestDescriptionBuilder = New RequestDescriptionBuilder(procedureId, procedureId)
-                    DBCommon.SetDbValue(MailOutRow, "include_report", Boolean.TrueString, DBCommon.DBTypeEnum.DBCBool)
+                    DBCommon.SetDbValue(MailOutRow, "include_report", Boolean.TrueString, DBCommon.DBTypeEnum.Boolean)
                     Dim ReportString As String = Report.BuildRequestText(CType(TypeOfMO, DBCommon.RequestTypeEnum), senderName, documentName, SpouseRelation.None, sex, isPhysical)
-                    DBCommon.SetDbValue(MailOutRow, "report_string", ReportString, DBCommon.DBTypeEnum.DBCString)
+                    DBCommon.SetDbValue(MailOutRow, "report_string", ReportString, DBCommon.DBTypeEnum.String)
                 End If
             End If
         End If
-        DBCommon.SetDbValue(MailOutRow, "document_name", documentName, DBCommon.DBTypeEnum.DBCString)
-        DBCommon.SetDbValue(MailOutRow, "measure_report_type", CStr(CInt(spouseState)), DBCommon.DBTypeEnum.DBCInteger)
+        DBCommon.SetDbValue(MailOutRow, "document_name", documentName, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(MailOutRow, "measure_report_type", CStr(CInt(spouseState)), DBCommon.DBTypeEnum.Integer)
         'для ходатайств не показывать в отчетах
         Dim ReportEtn As New Regex("^ходатайство", RegexOptions.IgnoreCase)
         If ReportEtn.IsMatch(MailOutRow.document_name) Then
             DBCommon.SetDbValue(MailOutRow, "type_request", (32).ToString(),
-                                DBCommon.DBTypeEnum.DBCInteger)
+                                DBCommon.DBTypeEnum.Integer)
         End If
         ' Logging follows the save and uses the row's final values, including any type_request
         ' override.
@@ -289,7 +289,7 @@ Public Class MailOutManager
 
         Dim MOutDS As MailOutDS = New MailOutDS
         Dim newMOutDSRow As MailOutDS.MailOutRow = MailOutBO.NewMailOutRow(MOutDS)
-        DBCommon.SetDbValue(newMOutDSRow, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.DBCGuid)
+        DBCommon.SetDbValue(newMOutDSRow, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.Guid)
 
         ' Passing the shared dataset makes SaveMailOutInfo only add its row. Saving, logging and
         ' refresh happen once below, and refreshList is not acted on there.
@@ -326,32 +326,32 @@ Public Class MailOutManager
         End If
         newMOutDSRow = MailOutBO.NewMailOutRow(mailOutData)
 
-        DBCommon.SetDbValue(newMOutDSRow, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.DBCGuid)
-        DBCommon.SetDbValue(newMOutDSRow, "is_list", Boolean.FalseString, DBCommon.DBTypeEnum.DBCBool)
+        DBCommon.SetDbValue(newMOutDSRow, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(newMOutDSRow, "is_list", Boolean.FalseString, DBCommon.DBTypeEnum.Boolean)
 
-        DBCommon.SetDbValue(newMOutDSRow, "send_date", Util.GetDate(outgoing_info.SendDate), DBCommon.DBTypeEnum.DBCDate)
-        DBCommon.SetDbValue(newMOutDSRow, "mail_number", outgoing_info.MailNumber, DBCommon.DBTypeEnum.DBCString)
-        DBCommon.SetDbValue(newMOutDSRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.DBCString)
-        DBCommon.SetDbValue(newMOutDSRow, "sender", outgoing_info.RecipientName, DBCommon.DBTypeEnum.DBCString)
-        DBCommon.SetDbValue(newMOutDSRow, "sender_address", outgoing_info.RecipientAddress, DBCommon.DBTypeEnum.DBCString)
+        DBCommon.SetDbValue(newMOutDSRow, "send_date", Util.GetDate(outgoing_info.SendDate), DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(newMOutDSRow, "mail_number", outgoing_info.MailNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(newMOutDSRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(newMOutDSRow, "sender", outgoing_info.RecipientName, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(newMOutDSRow, "sender_address", outgoing_info.RecipientAddress, DBCommon.DBTypeEnum.String)
 
         Dim typeEnvelope As String = Settings.Instance.AMailRegistryTypeEnvelope
         If Not String.IsNullOrEmpty(typeEnvelope) Then
-            DBCommon.SetDbValue(newMOutDSRow, "type_envelope", typeEnvelope, DBCommon.DBTypeEnum.DBCString)
+            DBCommon.SetDbValue(newMOutDSRow, "type_envelope", typeEnvelope, DBCommon.DBTypeEnum.String)
         End If
 
-        DBCommon.SetDbValue(newMOutDSRow, "type_request", CStr(CInt(outgoing_info.RequestType)), DBCommon.DBTypeEnum.DBCInteger)
-        DBCommon.SetDbValue(newMOutDSRow, "include_report", outgoing_info.IncludeReport.ToString(), DBCommon.DBTypeEnum.DBCBool)
-        DBCommon.SetDbValue(newMOutDSRow, "report_string", outgoing_info.ReportString, DBCommon.DBTypeEnum.DBCString)
-        DBCommon.SetDbValue(newMOutDSRow, "document_name", outgoing_info.DocumentName, DBCommon.DBTypeEnum.DBCString)
+        DBCommon.SetDbValue(newMOutDSRow, "type_request", CStr(CInt(outgoing_info.RequestType)), DBCommon.DBTypeEnum.Integer)
+        DBCommon.SetDbValue(newMOutDSRow, "include_report", outgoing_info.IncludeReport.ToString(), DBCommon.DBTypeEnum.Boolean)
+        DBCommon.SetDbValue(newMOutDSRow, "report_string", outgoing_info.ReportString, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(newMOutDSRow, "document_name", outgoing_info.DocumentName, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(newMOutDSRow, "measure_report_type", CStr(CInt(outgoing_info.MeasureReportType)),
-                            DBCommon.DBTypeEnum.DBCInteger)
+                            DBCommon.DBTypeEnum.Integer)
 
         ' Nothing means no deadline and is stored as null.
         If outgoing_info.ResponseWaitingDate <> Nothing Then
-            DBCommon.SetDbValue(newMOutDSRow, "response_waiting_date", Util.GetDate(outgoing_info.ResponseWaitingDate), DBCommon.DBTypeEnum.DBCDate)
+            DBCommon.SetDbValue(newMOutDSRow, "response_waiting_date", Util.GetDate(outgoing_info.ResponseWaitingDate), DBCommon.DBTypeEnum.Date)
         Else
-            DBCommon.SetDbValue(newMOutDSRow, "response_waiting_date", Nothing, DBCommon.DBTypeEnum.DBCDate)
+            DBCommon.SetDbValue(newMOutDSRow, "response_waiting_date", Nothing, DBCommon.DBTypeEnum.Date)
         End If
 
 
@@ -363,7 +363,7 @@ Public Class MailOutManager
                     .TypeNameHandling = TypeNameHandling.All
             }
             Dim strJson = JsonConvert.SerializeObject(outgoing_info.PacketRequestPersons, jsonSettings)
-            DBCommon.SetDbValue(newMOutDSRow, "personList_json", strJson, DBCommon.DBTypeEnum.DBCString)
+            DBCommon.SetDbValue(newMOutDSRow, "personList_json", strJson, DBCommon.DBTypeEnum.String)
         End If
 
         mailOutData.MailOut.AddMailOutRow(newMOutDSRow)

@@ -195,16 +195,16 @@ Partial Class ManagerProcedureForm
                     Dim managerData = BO.ManagerBO.GetById(Owner._managerId)
                     Dim managerRow = managerData.Manager(0)
 
-                    Dim insuranceJson = DBCommon.StringDBValue(managerRow, "insurance_json", DBCommon.DBTypeEnum.HTML)
+                    Dim insuranceJson = DBCommon.StringDBValue(managerRow, "insurance_json", DBCommon.DBTypeEnum.String)
 
-                    Dim insuranceForm = New FormInsuranceMain(insuranceJson, DBCommon.StringDBValue(managerRow, "ensurence_name", DBCommon.DBTypeEnum.HTML), DBCommon.StringDBValue(managerRow, "ensurence_number", DBCommon.DBTypeEnum.HTML))
+                    Dim insuranceForm = New FormInsuranceMain(insuranceJson, DBCommon.StringDBValue(managerRow, "ensurence_name", DBCommon.DBTypeEnum.String), DBCommon.StringDBValue(managerRow, "ensurence_number", DBCommon.DBTypeEnum.String))
                     If insuranceForm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                         ' After saving, the name and number columns are cleared, so the row keeps
                         ' insurance only in insurance_json.
-                        DBCommon.SetDbValue(managerRow, "insurance_json", CommonInsurance.GetJson(), DBCommon.DBTypeEnum.HTML)
-                        If Not String.IsNullOrEmpty(DBCommon.StringDBValue(managerRow, "ensurence_name", DBCommon.DBTypeEnum.HTML)) Or Not String.IsNullOrEmpty(DBCommon.StringDBValue(managerRow, "ensurence_number", DBCommon.DBTypeEnum.HTML)) Then
-                            DBCommon.SetDbValue(managerRow, "ensurence_name", String.Empty, DBCommon.DBTypeEnum.HTML)
-                            DBCommon.SetDbValue(managerRow, "ensurence_number", String.Empty, DBCommon.DBTypeEnum.HTML)
+                        DBCommon.SetDbValue(managerRow, "insurance_json", CommonInsurance.GetJson(), DBCommon.DBTypeEnum.String)
+                        If Not String.IsNullOrEmpty(DBCommon.StringDBValue(managerRow, "ensurence_name", DBCommon.DBTypeEnum.String)) Or Not String.IsNullOrEmpty(DBCommon.StringDBValue(managerRow, "ensurence_number", DBCommon.DBTypeEnum.String)) Then
+                            DBCommon.SetDbValue(managerRow, "ensurence_name", String.Empty, DBCommon.DBTypeEnum.String)
+                            DBCommon.SetDbValue(managerRow, "ensurence_number", String.Empty, DBCommon.DBTypeEnum.String)
                         End If
                         BO.ManagerBO.Update(managerData)
                     End If

@@ -474,12 +474,12 @@ Namespace CreditorClaims
             ' subsidiary tab in place.
             If _managerProcedureData.ManagerProcedure.Count <> 0 Then
                 _managerProcedureRow = _managerProcedureData.ManagerProcedure(0)
-                Text = "Свойства процедуры — " & DBCommon.StringDBValue(_managerProcedureRow, "d_name", DBCommon.DBTypeEnum.Text) & ", " & DBCommon.StringDBValue(_managerProcedureRow, "p_shortname", DBCommon.DBTypeEnum.Text)
+                Text = "Свойства процедуры — " & DBCommon.StringDBValue(_managerProcedureRow, "d_name", DBCommon.DBTypeEnum.String) & ", " & DBCommon.StringDBValue(_managerProcedureRow, "p_shortname", DBCommon.DBTypeEnum.String)
                 ' The button label reflects the archive state: a closed procedure offers
                 ' restoring, an open one offers archiving.
                 btnClose.Text = CStr(IIf(_managerProcedureRow.closed, "Вернуть из архива", "Архивировать процедуру"))
-                txtDescription.Text = DBCommon.StringDBValue(_managerProcedureRow, "description", DBCommon.DBTypeEnum.Text)
-                txtNote.Text = DBCommon.StringDBValue(_managerProcedureRow, "notes", DBCommon.DBTypeEnum.Text)
+                txtDescription.Text = DBCommon.StringDBValue(_managerProcedureRow, "description", DBCommon.DBTypeEnum.String)
+                txtNote.Text = DBCommon.StringDBValue(_managerProcedureRow, "notes", DBCommon.DBTypeEnum.String)
                 listRepr.LoadByProcId(_manProcId)
                 LoadAppealsJson(_managerProcedureRow.appeals)
                 LoadMeasures(_managerProcedureRow.measure)

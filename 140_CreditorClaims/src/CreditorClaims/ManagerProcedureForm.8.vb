@@ -559,7 +559,7 @@ Namespace CreditorClaims
                         Throw New NotSupportedException("Unknown command")
                 End Select
                 If _procedureState <> 1 AndAlso _procedureState <> 3 Then
-                    DBCommon.SetDbValue(_managerProcedureData.ManagerProcedure(0), "appeals", New JavaScriptSerializer().Serialize(_appeals), DBCommon.DBTypeEnum.Xml)
+                    DBCommon.SetDbValue(_managerProcedureData.ManagerProcedure(0), "appeals", New JavaScriptSerializer().Serialize(_appeals), DBCommon.DBTypeEnum.String)
                     BO.ManagerProcedureBO.Update(_managerProcedureData, Nothing)
                 End If
             Catch ex As Exception

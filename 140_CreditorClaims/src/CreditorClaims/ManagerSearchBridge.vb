@@ -406,19 +406,19 @@ Public Class ManagerSearchBridge
 
             ' The name and register number are written to the row only for a superuser.
             If WorkspaceState.IsSuperuser Then
-                DBCommon.SetDbValue(managerRow, "lastname", _searchModel.lastName.Trim(), DBCommon.DBTypeEnum.MsSql)
-                DBCommon.SetDbValue(managerRow, "firstname", _searchModel.firstName.Trim(), DBCommon.DBTypeEnum.MsSql)
-                DBCommon.SetDbValue(managerRow, "middlename", _searchModel.middleName.Trim(), DBCommon.DBTypeEnum.MsSql)
-                DBCommon.SetDbValue(managerRow, "elrolor_regnum", _searchModel.efrsb_numb.Trim(), DBCommon.DBTypeEnum.MsSql)
+                DBCommon.SetDbValue(managerRow, "lastname", _searchModel.lastName.Trim(), DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(managerRow, "firstname", _searchModel.firstName.Trim(), DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(managerRow, "middlename", _searchModel.middleName.Trim(), DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(managerRow, "elrolor_regnum", _searchModel.efrsb_numb.Trim(), DBCommon.DBTypeEnum.String)
                 DBCommon.SetDbValue(managerRow, "default_post_address", 0, DBCommon.DBTypeEnum.Integer)
 
                 Dim вMorphs = New Slepov.Russian.Morpher.Склонятель().Проанализировать(_searchModel.fio)
                 If (вMorphs IsNot Nothing) Then
                     ' The stored flag is true when the morpher's РодЧисло is 0. When analysis
                     ' returns Nothing, false is stored.
-                    DBCommon.SetDbValue(managerRow, "sex", вMorphs.РодЧисло = 0, DBCommon.DBTypeEnum.Bool)
+                    DBCommon.SetDbValue(managerRow, "sex", вMorphs.РодЧисло = 0, DBCommon.DBTypeEnum.Boolean)
                 Else
-                    DBCommon.SetDbValue(managerRow, "sex", False, DBCommon.DBTypeEnum.Bool)
+                    DBCommon.SetDbValue(managerRow, "sex", False, DBCommon.DBTypeEnum.Boolean)
                 End If
             End If
 

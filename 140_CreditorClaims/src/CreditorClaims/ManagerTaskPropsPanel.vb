@@ -178,7 +178,7 @@ Namespace CreditorClaims
 
             Dim manItem = manproc.ManagerProcedure(0)
             ' The value is parsed as a date and written to declaration_date.
-            DBCommon.SetDbValue(manItem, "declaration_date", dificationId, DBCommon.DBTypeEnum.ddvsmDate)
+            DBCommon.SetDbValue(manItem, "declaration_date", dificationId, DBCommon.DBTypeEnum.Date)
 
             ManagerProcedureBO.Update(manproc, Nothing)
 
@@ -361,20 +361,20 @@ Namespace CreditorClaims
                 Dim mailOutSet As MailOutDS = New MailOutDS()
 
                 Dim mailOutRow As MailOutDS.MailOutRow = MailOutBO.NewMailOutRow(mailOutSet)
-                DBCommon.SetDbValue(mailOutRow, "manproc_id", Util.FormatGuid(manualMailOutId), DBCommon.DBTypeEnum.ddvsmGUID)
-                DBCommon.SetDbValue(mailOutRow, "is_list", "False", DBCommon.DBTypeEnum.ddvsmBoolean)
+                DBCommon.SetDbValue(mailOutRow, "manproc_id", Util.FormatGuid(manualMailOutId), DBCommon.DBTypeEnum.Guid)
+                DBCommon.SetDbValue(mailOutRow, "is_list", "False", DBCommon.DBTypeEnum.Boolean)
 
                 ' Only the date part of sent is stored, passed as an SQL-format date string.
-                DBCommon.SetDbValue(mailOutRow, "send_date", Util.GetDate(sent.Date, Util.DateFormat.ddtfSql), DBCommon.DBTypeEnum.ddvsmDate)
+                DBCommon.SetDbValue(mailOutRow, "send_date", Util.GetDate(sent.Date, Util.DateFormat.ddtfSql), DBCommon.DBTypeEnum.Date)
 
-                DBCommon.SetDbValue(mailOutRow, "mail_number", IIf(Not String.IsNullOrEmpty(mailOutNumber), mailOutNumber, String.Empty), DBCommon.DBTypeEnum.ddvsmString)
-                DBCommon.SetDbValue(mailOutRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.ddvsmString)
-                DBCommon.SetDbValue(mailOutRow, "sender", IIf(Not String.IsNullOrEmpty(shortSenderName), shortSenderName, String.Empty), DBCommon.DBTypeEnum.ddvsmString)
-                DBCommon.SetDbValue(mailOutRow, "sender_address", IIf(Not String.IsNullOrEmpty(senderAddress), senderAddress, String.Empty), DBCommon.DBTypeEnum.ddvsmString)
+                DBCommon.SetDbValue(mailOutRow, "mail_number", IIf(Not String.IsNullOrEmpty(mailOutNumber), mailOutNumber, String.Empty), DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(mailOutRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(mailOutRow, "sender", IIf(Not String.IsNullOrEmpty(shortSenderName), shortSenderName, String.Empty), DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(mailOutRow, "sender_address", IIf(Not String.IsNullOrEmpty(senderAddress), senderAddress, String.Empty), DBCommon.DBTypeEnum.String)
                 ' The stored title is the document name followed by the full bank name, for
                 ' example "Запрос в банк <full bank name>".
-                DBCommon.SetDbValue(mailOutRow, "document_name", IIf(Not String.IsNullOrEmpty(documentName), documentName & " " & senderName, "Запрос в банк"), DBCommon.DBTypeEnum.ddvsmString)
-                DBCommon.SetDbValue(mailOutRow, "type_request", IIf(typeRequest > 0, typeRequest, String.Empty), DBCommon.DBTypeEnum.ddvsmInt)
+                DBCommon.SetDbValue(mailOutRow, "document_name", IIf(Not String.IsNullOrEmpty(documentName), documentName & " " & senderName, "Запрос в банк"), DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(mailOutRow, "type_request", IIf(typeRequest > 0, typeRequest, String.Empty), DBCommon.DBTypeEnum.Integer)
 
                 mailOutSet.MailOut.AddMailOutRow(mailOutRow)
                 ' Each call creates its own row. A batch therefore has no single transaction.
@@ -633,20 +633,20 @@ Namespace CreditorClaims
             Dim mailOutSet As MailOutDS = New MailOutDS()
 
             Dim mailOutRow As MailOutDS.MailOutRow = MailOutBO.NewMailOutRow(mailOutSet)
-            DBCommon.SetDbValue(mailOutRow, "manproc_id", Util.FormatGuid(manualMailOutId), DBCommon.DBTypeEnum.ddvsmGUID)
-            DBCommon.SetDbValue(mailOutRow, "is_list", "False", DBCommon.DBTypeEnum.ddvsmBoolean)
+            DBCommon.SetDbValue(mailOutRow, "manproc_id", Util.FormatGuid(manualMailOutId), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(mailOutRow, "is_list", "False", DBCommon.DBTypeEnum.Boolean)
 
-            DBCommon.SetDbValue(mailOutRow, "send_date", Util.GetDate(sent.Date, Util.DateFormat.ddtfSql), DBCommon.DBTypeEnum.ddvsmDate)
+            DBCommon.SetDbValue(mailOutRow, "send_date", Util.GetDate(sent.Date, Util.DateFormat.ddtfSql), DBCommon.DBTypeEnum.Date)
 
-            DBCommon.SetDbValue(mailOutRow, "mail_number", strMailOutNumber, DBCommon.DBTypeEnum.ddvsmString)
-            DBCommon.SetDbValue(mailOutRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.ddvsmString)
-            DBCommon.SetDbValue(mailOutRow, "sender", strSenderName, DBCommon.DBTypeEnum.ddvsmString)
-            DBCommon.SetDbValue(mailOutRow, "sender_address", strSenderAddress, DBCommon.DBTypeEnum.ddvsmString)
+            DBCommon.SetDbValue(mailOutRow, "mail_number", strMailOutNumber, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mailOutRow, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mailOutRow, "sender", strSenderName, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(mailOutRow, "sender_address", strSenderAddress, DBCommon.DBTypeEnum.String)
             ' The envelope type is written only when a registry envelope type is configured in the
             ' settings.
             Dim registryType As String = Settings.Instance.AMailRegistryTypeEnvelope
             If Not String.IsNullOrEmpty(registryType) Then
-                DBCommon.SetDbValue(mailOutRow, "type_envelope", registryType, DBCommon.DBTypeEnum.ddvsmString)
+                DBCommon.SetDbValue(mailOutRow, "type_envelope", registryType, DBCommon.DBTypeEnum.String)
             End If
 
             Dim typeRequest As Integer = 0
@@ -734,7 +734,7 @@ Namespace CreditorClaims
 
             '#End Region
 
-            DBCommon.SetDbValue(mailOutRow, "type_request", typeRequest, DBCommon.DBTypeEnum.ddvsmInt)
+            DBCommon.SetDbValue(mailOutRow, "type_request", typeRequest, DBCommon.DBTypeEnum.Integer)
 
             ' These request types, and the exact keywords ЕГРЮЛ and Коммерсант, are kept out of
             ' the report. Every other type is included, even when GetReportString returns an empty
@@ -748,15 +748,15 @@ Namespace CreditorClaims
                     typeRequest = 33 OrElse
                     strSendDate.Equals("ЕГРЮЛ") OrElse
                     strSendDate.Equals("Коммерсант") Then
-                DBCommon.SetDbValue(mailOutRow, "include_report", "False", DBCommon.DBTypeEnum.ddvsmBoolean)
+                DBCommon.SetDbValue(mailOutRow, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
 
             Else
-                DBCommon.SetDbValue(mailOutRow, "include_report", "True", DBCommon.DBTypeEnum.ddvsmBoolean)
-                DBCommon.SetDbValue(mailOutRow, "report_string", GetReportString(typeRequest, strSenderName, newDocumentName), DBCommon.DBTypeEnum.ddvsmString)
+                DBCommon.SetDbValue(mailOutRow, "include_report", "True", DBCommon.DBTypeEnum.Boolean)
+                DBCommon.SetDbValue(mailOutRow, "report_string", GetReportString(typeRequest, strSenderName, newDocumentName), DBCommon.DBTypeEnum.String)
             End If
             ' The title is written after the Select so that the per-type title overrides take
             ' effect.
-            DBCommon.SetDbValue(mailOutRow, "document_name", newDocumentName, DBCommon.DBTypeEnum.ddvsmString)
+            DBCommon.SetDbValue(mailOutRow, "document_name", newDocumentName, DBCommon.DBTypeEnum.String)
 
             mailOutSet.MailOut.AddMailOutRow(mailOutRow)
             MailOutBO.Create(mailOutSet)
@@ -1050,7 +1050,7 @@ Namespace CreditorClaims
                     .DebtorInfo = GetDebtorInfo(),
                     .ManagerInfo = GetManagerInfo(),
                     .ProcedureInfo = GetProcedureInfo(),
-                    .DeclarationDate = IIf(IsDBNull(manProcRow("declaration_date")), String.Empty, DBCommon.StringDBValue(manProcRow, "declaration_date", DBCommon.DBTypeEnum.ddvsmDate)),
+                    .DeclarationDate = IIf(IsDBNull(manProcRow("declaration_date")), String.Empty, DBCommon.StringDBValue(manProcRow, "declaration_date", DBCommon.DBTypeEnum.Date)),
                     .ReportingAccountingType = "1",
                     .IsSpouseRequest = _isSpouseRequest,
                     .MailOutMask = maskMailOut,

@@ -110,13 +110,13 @@ Public Class NewVehicleDialog
         ' values, including the vehicle group id in place of the empty one.
         ds.ItemList.AddItemListRow(dr)
 
-        DBCommon.SetDbValue(dr, "manproc_id", Util.FormatGuid(controlDificationId), DBCommon.DBTypeEnum.UID)
-        DBCommon.SetDbValue(dr, "group_id", Util.FormatGuid(groupId), DBCommon.DBTypeEnum.UID)
+        DBCommon.SetDbValue(dr, "manproc_id", Util.FormatGuid(controlDificationId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(dr, "group_id", Util.FormatGuid(groupId), DBCommon.DBTypeEnum.Guid)
 
-        DBCommon.SetDbValue(dr, "item_number", txtVehicleNumber.Text, DBCommon.DBTypeEnum.Str)
-        DBCommon.SetDbValue(dr, "name", txtModel.Text, DBCommon.DBTypeEnum.VarChar)
-        DBCommon.SetDbValue(dr, "made_year", txtMadeYear.Text, DBCommon.DBTypeEnum.Str)
-        DBCommon.SetDbValue(dr, "inventory_number", txtRegistrationNo.Text, DBCommon.DBTypeEnum.VarChar)
+        DBCommon.SetDbValue(dr, "item_number", txtVehicleNumber.Text, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(dr, "name", txtModel.Text, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(dr, "made_year", txtMadeYear.Text, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(dr, "inventory_number", txtRegistrationNo.Text, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(dr, "price_balance", 0, DBCommon.DBTypeEnum.Decimal)
         DBCommon.SetDbValue(dr, "price_permanent", 0, DBCommon.DBTypeEnum.Decimal)
         DBCommon.SetDbValue(dr, "price_estimation", 0, DBCommon.DBTypeEnum.Decimal)
@@ -138,9 +138,9 @@ Public Class NewVehicleDialog
         & "Номер свидетельства: " & " " & txtCertificate.Text & vbCrLf _
         & "Мощность (л.с./кВт): " & " " & txtHorsepower.Text & "/" & txtPowerKilowatt.Text & vbCrLf _
         & "VIN: " & " " & txtVIN.Text
-        DBCommon.SetDbValue(dr, "comment", way, DBCommon.DBTypeEnum.VarChar)
+        DBCommon.SetDbValue(dr, "comment", way, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(dr, "item_sum", 0, DBCommon.DBTypeEnum.Decimal)
-        DBCommon.SetDbValue(dr, "tag", 0, DBCommon.DBTypeEnum.Str)
+        DBCommon.SetDbValue(dr, "tag", 0, DBCommon.DBTypeEnum.String)
         BO.ItemListBO.Create(ds, Nothing)
     End Sub
 #End Region

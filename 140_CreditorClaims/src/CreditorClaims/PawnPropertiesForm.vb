@@ -100,7 +100,7 @@ Partial Public Class PawnPropertiesForm
         ' Change records can only be created from an existing root entry.
         chkCreateArch.Visible = If(IsNew, False, Root)
 
-        txtNumberLine.Text = DBCommon.StringDBValue(row, "number_line", DBCommon.DBTypeEnum.Int)
+        txtNumberLine.Text = DBCommon.StringDBValue(row, "number_line", DBCommon.DBTypeEnum.Integer)
         If IsNew Then
             txtDateIn.Text = Util.GetDate(Date.Now, Util.DateFormat.ShortDate)
             txtSum.Text = Util.FormatCurrency(0)
@@ -112,9 +112,9 @@ Partial Public Class PawnPropertiesForm
                 rootDateIn = GetDateIn(row.root_id)
             End If
             txtDateIn.Text = DBCommon.StringDBValue(row, "date_in", DBCommon.DBTypeEnum.DateTime)
-            txtContract.Text = DBCommon.StringDBValue(row, "contract", DBCommon.DBTypeEnum.Text)
-            txtSum.Text = DBCommon.StringDBValue(row, "pawn_sum", DBCommon.DBTypeEnum.Money)
-            txtNote.Text = DBCommon.StringDBValue(row, "note", DBCommon.DBTypeEnum.Text)
+            txtContract.Text = DBCommon.StringDBValue(row, "contract", DBCommon.DBTypeEnum.String)
+            txtSum.Text = DBCommon.StringDBValue(row, "pawn_sum", DBCommon.DBTypeEnum.Currency)
+            txtNote.Text = DBCommon.StringDBValue(row, "note", DBCommon.DBTypeEnum.String)
         End If
 
     End Sub
@@ -196,7 +196,7 @@ Partial Public Class PawnPropertiesForm
             If nextn > 0 Then
                 txtNumberLineNext.Text = nextn.ToString()
             End If
-            txtNumberLine.Text = DBCommon.StringDBValue(pawnRow, "number_line", DBCommon.DBTypeEnum.Int)
+            txtNumberLine.Text = DBCommon.StringDBValue(pawnRow, "number_line", DBCommon.DBTypeEnum.Integer)
         Else
             ' Unchecking restores the stored date that was replaced by today's date.
             txtDateIn.Text = DBCommon.StringDBValue(pawnRow, "date_in", DBCommon.DBTypeEnum.DateTime)
@@ -266,14 +266,14 @@ Partial Public Class PawnPropertiesForm
             Dim pawnTable As CreditorRegistryDS.CreditorClaimPawnDataTable = pawnData.CreditorClaimPawn
             ' Enabled only when chkCreateArch is checked.
             If txtNumberLineNext.Enabled Then
-                DBCommon.SetDbValue(pawnRow, "number_line", txtNumberLineNext.Text, DBCommon.DBTypeEnum.Int)
+                DBCommon.SetDbValue(pawnRow, "number_line", txtNumberLineNext.Text, DBCommon.DBTypeEnum.Integer)
             Else
-                DBCommon.SetDbValue(pawnRow, "number_line", txtNumberLine.Text, DBCommon.DBTypeEnum.Int)
+                DBCommon.SetDbValue(pawnRow, "number_line", txtNumberLine.Text, DBCommon.DBTypeEnum.Integer)
             End If
             DBCommon.SetDbValue(pawnRow, "date_in", txtDateIn.Text, DBCommon.DBTypeEnum.DateTime)
-            DBCommon.SetDbValue(pawnRow, "pawn_sum", txtSum.Text, DBCommon.DBTypeEnum.Money)
-            DBCommon.SetDbValue(pawnRow, "contract", txtContract.Text, DBCommon.DBTypeEnum.Text)
-            DBCommon.SetDbValue(pawnRow, "note", txtNote.Text, DBCommon.DBTypeEnum.Text)
+            DBCommon.SetDbValue(pawnRow, "pawn_sum", txtSum.Text, DBCommon.DBTypeEnum.Currency)
+            DBCommon.SetDbValue(pawnRow, "contract", txtContract.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(pawnRow, "note", txtNote.Text, DBCommon.DBTypeEnum.String)
 
             If IsNew Then
                 CreditorClaimPawnBO.Create(pawnData)

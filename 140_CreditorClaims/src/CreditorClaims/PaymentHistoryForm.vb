@@ -113,10 +113,10 @@ Public Class PaymentHistoryForm
         End Try
 
         Try
-            DBCommon.SetDbValue(Me.HistRow, "date_paid", Me.mtbDatePaid.Text, DBCommon.DBTypeEnum.dbDate)
-            DBCommon.SetDbValue(Me.HistRow, "comment", Me.txtComment.Text, DBCommon.DBTypeEnum.dbString)
-            DBCommon.SetDbValue(Me.HistRow, "sum_paid", Me.txtSumPaid.Text, DBCommon.DBTypeEnum.dbCurrency)
-            DBCommon.SetDbValue(Me.HistRow, "sum_rest", Me.txtSumRest.Text, DBCommon.DBTypeEnum.dbCurrency)
+            DBCommon.SetDbValue(Me.HistRow, "date_paid", Me.mtbDatePaid.Text, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(Me.HistRow, "comment", Me.txtComment.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(Me.HistRow, "sum_paid", Me.txtSumPaid.Text, DBCommon.DBTypeEnum.Currency)
+            DBCommon.SetDbValue(Me.HistRow, "sum_rest", Me.txtSumRest.Text, DBCommon.DBTypeEnum.Currency)
             Me.HistRow.root_id = Me.HistRow.hist_id
         Catch exception As Exception
             ' None keeps the dialog open, because btnOk would otherwise close it with OK.
@@ -156,10 +156,10 @@ Public Class PaymentHistoryForm
 #Region "Methods"
 
     Private Sub FillFormByHistory()
-        Me.mtbDatePaid.Text = DBCommon.StringDBValue(Me.HistRow, "date_paid", DBCommon.DBTypeEnum.dbDate)
-        Me.txtSumPaid.Text = DBCommon.StringDBValue(Me.HistRow, "sum_paid", DBCommon.DBTypeEnum.dbCurrency)
+        Me.mtbDatePaid.Text = DBCommon.StringDBValue(Me.HistRow, "date_paid", DBCommon.DBTypeEnum.Date)
+        Me.txtSumPaid.Text = DBCommon.StringDBValue(Me.HistRow, "sum_paid", DBCommon.DBTypeEnum.Currency)
         Me.txtSumRest.Text = Me.rest.ToString("#,0.00")
-        Me.txtComment.Text = DBCommon.StringDBValue(Me.HistRow, "comment", DBCommon.DBTypeEnum.dbString)
+        Me.txtComment.Text = DBCommon.StringDBValue(Me.HistRow, "comment", DBCommon.DBTypeEnum.String)
     End Sub
 
     Private Sub InitDataFromDeal()

@@ -833,19 +833,19 @@ Public Class ProcedureTeamPropsForm
             ' An invalid or empty date is stored as null. Start date and contract payment date are
             ' written only when valid, so clearing those fields keeps the previous value.
             If DateIsValid(mtbDealDate, False) Then
-                DBCommon.SetDbValue(manProcTeamRow, "doc_date", mtbDealDate.Text(), DBTypeEnum.String_Date)
+                DBCommon.SetDbValue(manProcTeamRow, "doc_date", mtbDealDate.Text(), DBTypeEnum.Date)
             Else
-                DBCommon.SetDbValue(manProcTeamRow, "doc_date", Nothing, DBTypeEnum.String_Date)
+                DBCommon.SetDbValue(manProcTeamRow, "doc_date", Nothing, DBTypeEnum.Date)
             End If
 
             If DateIsValid(mtbCourtDate, False) Then
-                DBCommon.SetDbValue(manProcTeamRow, "court_date", mtbCourtDate.Text(), DBTypeEnum.String_Date)
+                DBCommon.SetDbValue(manProcTeamRow, "court_date", mtbCourtDate.Text(), DBTypeEnum.Date)
             Else
                 manProcTeamRow.Setcourt_dateNull()
             End If
 
             If DateIsValid(mtbDealStartDate, False) Then
-                DBCommon.SetDbValue(manProcTeamRow, "starting_date", mtbDealStartDate.Text(), DBTypeEnum.String_Date)
+                DBCommon.SetDbValue(manProcTeamRow, "starting_date", mtbDealStartDate.Text(), DBTypeEnum.Date)
             End If
 
             manProcTeamRow.expiration_type = FuzzyEventEnumByName(cbEventKind.SelectedItem)
@@ -863,12 +863,12 @@ Public Class ProcedureTeamPropsForm
                     Dim is_terminated = manProcTeamRow.is_terminated
                     ' The termination date text box handler has already copied the date into this
                     ' row; this line writes it back through SetDbValue.
-                    DBCommon.SetDbValue(manProcTeamRow, "terminated_date", CStr(GetFirstManProcTeamRow.terminated_date), DBTypeEnum.String_Date)
+                    DBCommon.SetDbValue(manProcTeamRow, "terminated_date", CStr(GetFirstManProcTeamRow.terminated_date), DBTypeEnum.Date)
                     If (Not is_terminated) Then SendStatisticRevokeClaim()
                 End If
             Else
                 DBCommon.SetDbValue(manProcTeamRow, "is_terminated", CStr(False), DBTypeEnum.Boolean)
-                DBCommon.SetDbValue(manProcTeamRow, "terminated_date", Nothing, DBTypeEnum.String_Date)
+                DBCommon.SetDbValue(manProcTeamRow, "terminated_date", Nothing, DBTypeEnum.Date)
                 DBCommon.SetDbValue(manProcTeamRow, "termination_agreement", Nothing)
             End If
             DBCommon.SetDbValue(manProcTeamRow, "lastname", txtLastname.Text)
@@ -883,7 +883,7 @@ Public Class ProcedureTeamPropsForm
             DBCommon.SetDbValue(manProcTeamRow, "is_organization", chOrg.Checked.ToString(), DBTypeEnum.Boolean)
             DBCommon.SetDbValue(manProcTeamRow, "inn", txtINN.Text)
             If DateIsValid(mtbDateOnContractPay, False) Then
-                DBCommon.SetDbValue(manProcTeamRow, "contract_payment_date", mtbDateOnContractPay.Text(), DBTypeEnum.String_Date)
+                DBCommon.SetDbValue(manProcTeamRow, "contract_payment_date", mtbDateOnContractPay.Text(), DBTypeEnum.Date)
             End If
             DBCommon.SetDbValue(manProcTeamRow, "is_create_cur_claim", chbIsCreateCurClaim.Checked.ToString(), DBTypeEnum.Boolean)
             ' Stores the list index, not a queue number, so its meaning depends on

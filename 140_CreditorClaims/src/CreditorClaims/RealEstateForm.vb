@@ -233,13 +233,13 @@ Public Class RealEstateForm
             ' writing. If the last item is 7, this row gets 8.
             SetDbValue(dr, "item_number", ItemListBO.GetLastNumber(main_Group_ID, Nothing) + 1, DBCommon.DBTypeEnum.Integer)
             SetDbValue(dr, "group_id", Util.FormatGuid(secondary_group), DBCommon.DBTypeEnum.[Guid])
-            SetDbValue(dr, "g_name", comboNameObject.SelectedItem.ToString(), DBCommon.DBTypeEnum.Text)
-            SetDbValue(dr, "name", txtNameNewObject.Text(), DBCommon.DBTypeEnum.Text)
+            SetDbValue(dr, "g_name", comboNameObject.SelectedItem.ToString(), DBCommon.DBTypeEnum.String)
+            SetDbValue(dr, "name", txtNameNewObject.Text(), DBCommon.DBTypeEnum.String)
             SetDbValue(dr, "price_balance", 0, DBCommon.DBTypeEnum.[Decimal])
             SetDbValue(dr, "price_permanent", 0, DBCommon.DBTypeEnum.[Decimal])
             SetDbValue(dr, "price_estimation", 0, DBCommon.DBTypeEnum.[Decimal])
             SetDbValue(dr, "price_sold", "0", DBCommon.DBTypeEnum.[Decimal])
-            SetDbValue(dr, "json", jsonstring, DBCommon.DBTypeEnum.Text)
+            SetDbValue(dr, "json", jsonstring, DBCommon.DBTypeEnum.String)
 
             ' The comment is left empty when there is no additional information. Otherwise it is
             ' the labelled text, e.g. "Дополнительная информация: " followed by txtInfo.
@@ -247,7 +247,7 @@ Public Class RealEstateForm
             If Not txtInfo.Text.Equals(String.Empty) Then
                 comment_note = comment_note & "Дополнительная информация: " & txtInfo.Text
             End If
-            SetDbValue(dr, "comment", comment_note, DBCommon.DBTypeEnum.Text)
+            SetDbValue(dr, "comment", comment_note, DBCommon.DBTypeEnum.String)
             SetDbValue(dr, "item_sum", 0, DBCommon.DBTypeEnum.[Decimal])
             SetDbValue(dr, "tag", 0, DBCommon.DBTypeEnum.Integer)
 

@@ -129,7 +129,7 @@ Partial Public Class RepresentativeForm
                     txtName.Text = Row.name
                 End If
 
-                StringDBValue(Row, "name", DBTypeEnum.NVarChar)
+                StringDBValue(Row, "name", DBTypeEnum.String)
             End If
 
             If String.IsNullOrEmpty(txtPassport.Text) Then
@@ -137,7 +137,7 @@ Partial Public Class RepresentativeForm
                     txtPassport.Text = Row.passport
                 End If
 
-                StringDBValue(Row, "passport", DBTypeEnum.NVarChar)
+                StringDBValue(Row, "passport", DBTypeEnum.String)
             End If
 
             If String.IsNullOrEmpty(txtAddress.Text) Then
@@ -145,7 +145,7 @@ Partial Public Class RepresentativeForm
                     txtAddress.Text = Row.address
                 End If
 
-                StringDBValue(Row, "address", DBTypeEnum.NVarChar)
+                StringDBValue(Row, "address", DBTypeEnum.String)
             End If
 
             If String.IsNullOrEmpty(txtDoverenost.Text) Then
@@ -153,12 +153,12 @@ Partial Public Class RepresentativeForm
                     txtDoverenost.Text = Row.document
                 End If
 
-                StringDBValue(Row, "document", DBTypeEnum.NVarChar)
+                StringDBValue(Row, "document", DBTypeEnum.String)
             End If
 
             ' A null status reads as 0.
             Dim status As Integer = IntDBValue(Row, "status", 0)
-            Dim custom_status As String = StringDBValue(Row, "custom_status", DBTypeEnum.NVarChar)
+            Dim custom_status As String = StringDBValue(Row, "custom_status", DBTypeEnum.String)
             Dim cmbStatus As String = AssemblyRepresentativeBO.GetTextStatus(status, custom_status)
 
             ' Statuses not among the three offered items go to Text instead of SelectedItem.

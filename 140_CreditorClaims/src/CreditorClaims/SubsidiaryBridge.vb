@@ -188,7 +188,7 @@ Public Class SubsidiaryBridge : Implements ISubsidiaryBridge
 
                         ' The text from the dialog is stored as a date value, and the dataset is
                         ' then written back in one update.
-                        DBCommon.SetDbValue(mp, "declaration_date", dialog.txtDate.Text, DBCommon.DBTypeEnum.DateTimeDB)
+                        DBCommon.SetDbValue(mp, "declaration_date", dialog.txtDate.Text, DBCommon.DBTypeEnum.DateTime)
 
                         BO.ManagerProcedureBO.Update(dsMP, Nothing)
                     End If

@@ -77,9 +77,9 @@ Public Class UserPropertiesForm
         Me._userData = UserBO.GetById(Me._userId)
 
         Dim user As UserDS.UserRow = Me._userData.User(0)
-        Me.Text = "Свойства пользователя — " & StringDBValue(user, "login", DBTypeEnum.nvarchar)
+        Me.Text = "Свойства пользователя — " & StringDBValue(user, "login", DBTypeEnum.String)
 
-        Me.txtLogin.Text = StringDBValue(user, "login", DBTypeEnum.nvarchar)
+        Me.txtLogin.Text = StringDBValue(user, "login", DBTypeEnum.String)
         If IntDBValue(user, "accesslevel", 0) = AccessLevelEnum.admin Then
             Me.rbtAdmin.Checked = True
         Else
@@ -139,20 +139,20 @@ Public Class UserPropertiesForm
         End If
 
         Dim user As UserDS.UserRow = _userData.User(0)
-        SetDbValue(user, "login", login, DBTypeEnum.nvarchar)
+        SetDbValue(user, "login", login, DBTypeEnum.String)
         If Me.rbtAdmin.Checked Then
             ' Stored as the enum's numeric text, which LoadData reads back as an integer.
-            SetDbValue(user, "accesslevel", AccessLevelEnum.admin.ToString("d"), DBTypeEnum.varchar)
+            SetDbValue(user, "accesslevel", AccessLevelEnum.admin.ToString("d"), DBTypeEnum.String)
         Else
-            SetDbValue(user, "accesslevel", AccessLevelEnum.user.ToString("d"), DBTypeEnum.varchar)
+            SetDbValue(user, "accesslevel", AccessLevelEnum.user.ToString("d"), DBTypeEnum.String)
         End If
         ' The password is written only when the panel is shown; otherwise the stored hash is left
         ' as loaded.
         If Me.pnlPassword.Visible Then
             Dim pswdHash As String = ComputeHashValue(Me.txtPassword.Text)
-            SetDbValue(user, "password", pswdHash, DBTypeEnum.nvarchar)
+            SetDbValue(user, "password", pswdHash, DBTypeEnum.String)
         End If
-        SetDbValue(user, "manager_id", Util.FormatGuid(WorkspaceState.CurrentManagerId), DBTypeEnum.guid)
+        SetDbValue(user, "manager_id", Util.FormatGuid(WorkspaceState.CurrentManagerId), DBTypeEnum.Guid)
 
         Try
             If Me._isNewUser Then

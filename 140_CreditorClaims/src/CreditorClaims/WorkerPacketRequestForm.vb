@@ -89,7 +89,7 @@ Public Class WorkerPacketRequestForm
         Dim currentManagerProcedure = ManagerProcedureBO.GetByManProcId(Me._manProcId).ManagerProcedure(0)
         ' ManagerProcedure(0) requires the procedure row to exist. The declaration date is an
         ' empty string when null, otherwise the text formatted by DBCommon.
-        Dim info As New WorkerPacketRequestInfo() With {.Workers = GetWorkers(), .DebtorInfo = GetDebtorInfo(), .ManagerInfo = GetManagerInfo(), .ProcedureInfo = GetProcedureInfo(), .RequestType = Me._requestType, .DeclarationDate = CType(IIf(IsDBNull(currentManagerProcedure("declaration_date")), String.Empty, DBCommon.StringDBValue(currentManagerProcedure, "declaration_date", DBCommon.DBTypeEnum.Date_)), String)}
+        Dim info As New WorkerPacketRequestInfo() With {.Workers = GetWorkers(), .DebtorInfo = GetDebtorInfo(), .ManagerInfo = GetManagerInfo(), .ProcedureInfo = GetProcedureInfo(), .RequestType = Me._requestType, .DeclarationDate = CType(IIf(IsDBNull(currentManagerProcedure("declaration_date")), String.Empty, DBCommon.StringDBValue(currentManagerProcedure, "declaration_date", DBCommon.DBTypeEnum.Date)), String)}
 
         Return JsonConvert.SerializeObject(info)
     End Function
@@ -942,23 +942,23 @@ Public Class WorkerPacketRequestForm
         Dim ds = New MailOutDS()
         Dim row As MailOutDS.MailOutRow = MailOutBO.NewMailOutRow(ds)
 
-        DBCommon.SetDbValue(row, "manproc_id", Util.FormatGuid(manProcId), DBCommon.DBTypeEnum.Guid_)
-        DBCommon.SetDbValue(row, "is_list", "False", DBCommon.DBTypeEnum.Boolean_)
+        DBCommon.SetDbValue(row, "manproc_id", Util.FormatGuid(manProcId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(row, "is_list", "False", DBCommon.DBTypeEnum.Boolean)
 
-        DBCommon.SetDbValue(row, "send_date", Util.GetDate(docDate.Date), DBCommon.DBTypeEnum.Date_)
-        DBCommon.SetDbValue(row, "mail_number", mail_out_number, DBCommon.DBTypeEnum.String_)
-        DBCommon.SetDbValue(row, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String_)
-        DBCommon.SetDbValue(row, "sender", sender, DBCommon.DBTypeEnum.String_)
-        DBCommon.SetDbValue(row, "sender_address", sender_address, DBCommon.DBTypeEnum.String_)
+        DBCommon.SetDbValue(row, "send_date", Util.GetDate(docDate.Date), DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(row, "mail_number", mail_out_number, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "sender", sender, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "sender_address", sender_address, DBCommon.DBTypeEnum.String)
 
-        DBCommon.SetDbValue(row, "type_request", CStr(MailOutTypeRequestEnum.None), DBCommon.DBTypeEnum.Enum_)
-        DBCommon.SetDbValue(row, "include_report", "False", DBCommon.DBTypeEnum.Boolean_)
-        DBCommon.SetDbValue(row, "document_name", documentName, DBCommon.DBTypeEnum.String_)
+        DBCommon.SetDbValue(row, "type_request", CStr(MailOutTypeRequestEnum.None), DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
+        DBCommon.SetDbValue(row, "document_name", documentName, DBCommon.DBTypeEnum.String)
         ' type_envelope is written only when the setting is non-empty; otherwise the value
         ' NewMailOutRow gave stays.
         Dim typeEnvelope = Settings.Instance.AMailRegistryTypeEnvelope
         If Not String.IsNullOrEmpty(typeEnvelope) Then
-            DBCommon.SetDbValue(row, "type_envelope", typeEnvelope, DBCommon.DBTypeEnum.String_)
+            DBCommon.SetDbValue(row, "type_envelope", typeEnvelope, DBCommon.DBTypeEnum.String)
         End If
         ds.MailOut.AddMailOutRow(row)
 

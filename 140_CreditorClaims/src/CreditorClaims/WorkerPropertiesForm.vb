@@ -140,10 +140,10 @@ Public Class WorkerPropertiesForm
         txtFirstName.Text = StringDBValue(row, "firstname")
         txtMiddleName.Text = StringDBValue(row, "middlename")
 
-        txtNotification_Date.Text = StringDBValue(row, "date_notification", DBTypeEnum.ftDate)
-        txtOrder_Date.Text = StringDBValue(row, "order_date", DBTypeEnum.ftDate)
-        txtOrder_Number.Text = StringDBValue(row, "order_number", DBTypeEnum.ftString)
-        txtPosition.Text = StringDBValue(row, "position", DBTypeEnum.ftString)
+        txtNotification_Date.Text = StringDBValue(row, "date_notification", DBTypeEnum.Date)
+        txtOrder_Date.Text = StringDBValue(row, "order_date", DBTypeEnum.Date)
+        txtOrder_Number.Text = StringDBValue(row, "order_number", DBTypeEnum.String)
+        txtPosition.Text = StringDBValue(row, "position", DBTypeEnum.String)
 
         cbIsMemberAssembly.Checked = BoolDBValue(row, "is_member_assembly")
     End Sub
@@ -262,16 +262,16 @@ Public Class WorkerPropertiesForm
             SetDbValue(row, "firstname", txtFirstName.Text.Trim)
             SetDbValue(row, "middlename", txtMiddleName.Text.Trim)
 
-            SetDbValue(row, "deptor_id", Util.FormatGuid(_deptorID), DBTypeEnum.ftUniqueIdentifier)
+            SetDbValue(row, "deptor_id", Util.FormatGuid(_deptorID), DBTypeEnum.Guid)
 
-            SetDbValue(row, "date_notification", txtNotification_Date.Text, DBTypeEnum.ftDate)
-            SetDbValue(row, "order_date", txtOrder_Date.Text, DBTypeEnum.ftDate)
+            SetDbValue(row, "date_notification", txtNotification_Date.Text, DBTypeEnum.Date)
+            SetDbValue(row, "order_date", txtOrder_Date.Text, DBTypeEnum.Date)
             SetDbValue(row, "order_number", txtOrder_Number.Text)
 
             SetDbValue(row, "position", txtPosition.Text)
 
             ' The checkbox is passed as the text of the Boolean, typed as ftBoolean.
-            SetDbValue(row, "is_member_assembly", CStr(cbIsMemberAssembly.Checked), DBTypeEnum.ftBoolean)
+            SetDbValue(row, "is_member_assembly", CStr(cbIsMemberAssembly.Checked), DBTypeEnum.Boolean)
 
             ' A clipboard worker has _isNewWorker False but is still inserted under its own ID, so
             ' it takes the Create path, not Update.
@@ -347,15 +347,15 @@ Public Class WorkerPropertiesForm
             SetDbValue(row, "firstname", txtFirstName.Text.Trim)
             SetDbValue(row, "middlename", txtMiddleName.Text.Trim)
 
-            SetDbValue(row, "deptor_id", Util.FormatGuid(_deptorID), DBTypeEnum.ftUniqueIdentifier)
+            SetDbValue(row, "deptor_id", Util.FormatGuid(_deptorID), DBTypeEnum.Guid)
 
-            SetDbValue(row, "date_notification", txtNotification_Date.Text, DBTypeEnum.ftDate)
-            SetDbValue(row, "order_date", txtOrder_Date.Text, DBTypeEnum.ftDate)
+            SetDbValue(row, "date_notification", txtNotification_Date.Text, DBTypeEnum.Date)
+            SetDbValue(row, "order_date", txtOrder_Date.Text, DBTypeEnum.Date)
             SetDbValue(row, "order_number", txtOrder_Number.Text)
 
             SetDbValue(row, "position", txtPosition.Text)
 
-            SetDbValue(row, "is_member_assembly", CStr(cbIsMemberAssembly.Checked), DBTypeEnum.ftBoolean)
+            SetDbValue(row, "is_member_assembly", CStr(cbIsMemberAssembly.Checked), DBTypeEnum.Boolean)
 
             ' Continue is enabled only for new workers (see txt_TextChanged), so this always
             ' inserts.

@@ -313,16 +313,16 @@ Public Class MailInPropsForm
             Else
                 _mailId = _mailInRow.mail_id
             End If
-            DBCommon.SetDbValue(_mailInRow, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.dbGuid)
-            DBCommon.SetDbValue(_mailInRow, "mail_number", MailInBO.GetNextMailInNumber(_manProcId, Nothing), DBCommon.DBTypeEnum.dbString)
-            DBCommon.SetDbValue(_mailInRow, "sender", String.Empty, DBCommon.DBTypeEnum.dbString)
-            DBCommon.SetDbValue(_mailInRow, "document_name", String.Empty, DBCommon.DBTypeEnum.dbString)
-            DBCommon.SetDbValue(_mailInRow, "send_date", String.Empty, DBCommon.DBTypeEnum.dbDate)
-            DBCommon.SetDbValue(_mailInRow, "receipt_date", DateTime.Now.ToShortDateString(), DBCommon.DBTypeEnum.dbDate)
-            DBCommon.SetDbValue(_mailInRow, "notes", String.Empty, DBCommon.DBTypeEnum.dbString)
-            DBCommon.SetDbValue(_mailInRow, "reply_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.dbGuid)
-            DBCommon.SetDbValue(_mailInRow, "include_report", CStr(False), DBCommon.DBTypeEnum.dbBool)
-            DBCommon.SetDbValue(_mailInRow, "report_string", String.Empty, DBCommon.DBTypeEnum.dbString)
+            DBCommon.SetDbValue(_mailInRow, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(_mailInRow, "mail_number", MailInBO.GetNextMailInNumber(_manProcId, Nothing), DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_mailInRow, "sender", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_mailInRow, "document_name", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_mailInRow, "send_date", String.Empty, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(_mailInRow, "receipt_date", DateTime.Now.ToShortDateString(), DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(_mailInRow, "notes", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_mailInRow, "reply_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(_mailInRow, "include_report", CStr(False), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(_mailInRow, "report_string", String.Empty, DBCommon.DBTypeEnum.String)
             _mailDS.MailIn.AddMailInRow(_mailInRow)
         Else
             _mailDS = MailInBO.GetById(_mailId)
@@ -349,7 +349,7 @@ Public Class MailInPropsForm
             If _replyId = Guid.Empty Then
                 _replyId = CType(IIf(Not _mailInRow.Isreply_idNull(), _mailInRow.reply_id, Guid.Empty), Guid)
             End If
-            DBCommon.SetDbValue(_mailInRow, "reply_id", Util.FormatGuid(_replyId), DBCommon.DBTypeEnum.dbGuid)
+            DBCommon.SetDbValue(_mailInRow, "reply_id", Util.FormatGuid(_replyId), DBCommon.DBTypeEnum.Guid)
             _mailOutDS = MailOutBO.GetByManProcIdAndMailId(_manProcId, _replyId)
             _mailOutWithoutReplyDS = MailOutBO.GetWithoutReplyByManProcIdAndMailId(_manProcId, _replyId)
         ElseIf _isLinkedFromOutgoing Then
@@ -601,7 +601,7 @@ Public Class MailInPropsForm
             ' manager's full name, not the outgoing's sender.
             linkSender.txtText.Text = String.Format("{0}, {1}", DebtorRow.name, DeptorBO.GetDebtorManagerFullName(DebtorRow))
         Else
-            linkSender.txtText.Text = DBCommon.StringDBValue(row, "sender", DBCommon.DBTypeEnum.dbString)
+            linkSender.txtText.Text = DBCommon.StringDBValue(row, "sender", DBCommon.DBTypeEnum.String)
         End If
         Dim spouseText As String = String.Format(" по {0} должника", IIf(DebtorRow.sex, "супруге", "супругу"))
         ' The spouse wording depends on the debtor's sex. Contains also guarantees the name is
@@ -631,10 +631,10 @@ Public Class MailInPropsForm
             comboTypeRequest.SelectedValue = RequestCodes.NormalizeRequestType(DBCommon.IntDBValue(row, "type_request", 0))
             If comboTypeRequest.SelectedValue = DBCommon.RequestTypeEnum.Debtor Then
                 linkSender.txtText.Text = String.Format("{0}, {1}", DebtorRow.name, DeptorBO.GetDebtorManagerFullName(DebtorRow))
-            ElseIf String.IsNullOrEmpty(DBCommon.StringDBValue(row, "sender", DBCommon.DBTypeEnum.dbString)) Then
+            ElseIf String.IsNullOrEmpty(DBCommon.StringDBValue(row, "sender", DBCommon.DBTypeEnum.String)) Then
                 linkSender.txtText.Text = _mailInRow.sender
             Else
-                linkSender.txtText.Text = DBCommon.StringDBValue(row, "sender", DBCommon.DBTypeEnum.dbString)
+                linkSender.txtText.Text = DBCommon.StringDBValue(row, "sender", DBCommon.DBTypeEnum.String)
             End If
             If comboTypeRequest.SelectedIndex < 1 Then
                 txtDocumentName.Text = "Ответ на запрос"
@@ -770,20 +770,20 @@ Public Class MailInPropsForm
     ''' </summary>
     Private Sub SaveToRow(sender As Object, e As EventArgs, Optional withoutReply As Boolean = False)
         If ValidateForm() Then
-            DBCommon.SetDbValue(_mailInRow, "mail_number", txtMailNumber.Text, DBCommon.DBTypeEnum.dbString)
-            DBCommon.SetDbValue(_mailInRow, "document_name", txtDocumentName.Text, DBCommon.DBTypeEnum.dbString)
-            DBCommon.SetDbValue(_mailInRow, "sender", linkSender.txtText.Text, DBCommon.DBTypeEnum.dbString)
+            DBCommon.SetDbValue(_mailInRow, "mail_number", txtMailNumber.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_mailInRow, "document_name", txtDocumentName.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_mailInRow, "sender", linkSender.txtText.Text, DBCommon.DBTypeEnum.String)
             If _contactId = Guid.Empty Then
                 _mailInRow.Setcontact_idNull()
             Else
                 _mailInRow.contact_id = _contactId
             End If
             If withoutReply Then
-                DBCommon.SetDbValue(_mailInRow, "number_reply", String.Empty, DBCommon.DBTypeEnum.dbString)
+                DBCommon.SetDbValue(_mailInRow, "number_reply", String.Empty, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(_mailInRow, "number_reply", _replySearch.ComboBox.Text, DBCommon.DBTypeEnum.dbString)
+                DBCommon.SetDbValue(_mailInRow, "number_reply", _replySearch.ComboBox.Text, DBCommon.DBTypeEnum.String)
             End If
-            DBCommon.SetDbValue(_mailInRow, "type_reply", CStr(comboTypeRequest.SelectedValue), DBCommon.DBTypeEnum.dbInt)
+            DBCommon.SetDbValue(_mailInRow, "type_reply", CStr(comboTypeRequest.SelectedValue), DBCommon.DBTypeEnum.Integer)
             ' When the link lives on the outgoing side, or the user chose to save without one,
             ' this row's reply_id stays null.
             If withoutReply OrElse _isLinkedFromOutgoing Then
@@ -791,7 +791,7 @@ Public Class MailInPropsForm
             Else
                 Dim selected = CType(_replySearch.ComboBox.SelectedItem, SelectSearch)
                 If selected IsNot Nothing Then
-                    DBCommon.SetDbValue(_mailInRow, "reply_id", selected.Item("mail_id").ToString(), DBCommon.DBTypeEnum.dbGuid)
+                    DBCommon.SetDbValue(_mailInRow, "reply_id", selected.Item("mail_id").ToString(), DBCommon.DBTypeEnum.Guid)
                     _isReply = True
                 End If
             End If
@@ -800,33 +800,33 @@ Public Class MailInPropsForm
             End If
             ' A date that does not validate is stored as null, not as the partial mask text.
             If ValidationContext.DateIsValid(mtbSendDate, False) Then
-                DBCommon.SetDbValue(_mailInRow, "send_date", mtbSendDate.Text, DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(_mailInRow, "send_date", mtbSendDate.Text, DBCommon.DBTypeEnum.Date)
             Else
-                DBCommon.SetDbValue(_mailInRow, "send_date", Nothing, DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(_mailInRow, "send_date", Nothing, DBCommon.DBTypeEnum.Date)
             End If
             If ValidationContext.DateIsValid(mtbReceiptDate, False) Then
-                DBCommon.SetDbValue(_mailInRow, "receipt_date", mtbReceiptDate.Text, DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(_mailInRow, "receipt_date", mtbReceiptDate.Text, DBCommon.DBTypeEnum.Date)
             Else
-                DBCommon.SetDbValue(_mailInRow, "receipt_date", Nothing, DBCommon.DBTypeEnum.dbDate)
+                DBCommon.SetDbValue(_mailInRow, "receipt_date", Nothing, DBCommon.DBTypeEnum.Date)
             End If
-            DBCommon.SetDbValue(_mailInRow, "include_report", cbInReportMeasures.Checked.ToString(), DBCommon.DBTypeEnum.dbBool)
-            DBCommon.SetDbValue(_mailInRow, "include_report_other_data", cbInReportOtherData.Checked.ToString(), DBCommon.DBTypeEnum.dbBool)
-            DBCommon.SetDbValue(_mailInRow, "include_report_applications", cbInReportApplications.Checked.ToString(), DBCommon.DBTypeEnum.dbBool)
+            DBCommon.SetDbValue(_mailInRow, "include_report", cbInReportMeasures.Checked.ToString(), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(_mailInRow, "include_report_other_data", cbInReportOtherData.Checked.ToString(), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(_mailInRow, "include_report_applications", cbInReportApplications.Checked.ToString(), DBCommon.DBTypeEnum.Boolean)
             ' The gray placeholder text is never saved. A note or wording that equals the
             ' placeholder exactly is stored as empty.
             If txtNotes.Text = NotesPlaceholder Then
-                DBCommon.SetDbValue(_mailInRow, "notes", String.Empty, DBCommon.DBTypeEnum.dbString)
+                DBCommon.SetDbValue(_mailInRow, "notes", String.Empty, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(_mailInRow, "notes", txtNotes.Text, DBCommon.DBTypeEnum.dbString)
+                DBCommon.SetDbValue(_mailInRow, "notes", txtNotes.Text, DBCommon.DBTypeEnum.String)
             End If
             If txtMeasureText.Text = MeasureTextPlaceholder Then
-                DBCommon.SetDbValue(_mailInRow, "report_string", String.Empty, DBCommon.DBTypeEnum.dbString)
+                DBCommon.SetDbValue(_mailInRow, "report_string", String.Empty, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(_mailInRow, "report_string", txtMeasureText.Text, DBCommon.DBTypeEnum.dbString)
+                DBCommon.SetDbValue(_mailInRow, "report_string", txtMeasureText.Text, DBCommon.DBTypeEnum.String)
             End If
             ' code_mark is written back only when the loaded row had one. A null stays null.
             If _codeMark.HasValue Then
-                DBCommon.SetDbValue(_mailInRow, "code_mark", CStr(CInt(_codeMark.Value)), DBCommon.DBTypeEnum.dbShort)
+                DBCommon.SetDbValue(_mailInRow, "code_mark", CStr(CInt(_codeMark.Value)), DBCommon.DBTypeEnum.SmallInt)
             End If
         End If
     End Sub
@@ -938,7 +938,7 @@ Public Class MailInPropsForm
                 End If
                 For Each row As MailOutDS.MailOutRow In _mailOutDS.MailOut
                     If Not row.Isreply_idNull() AndAlso row.reply_id = _mailInRow.mail_id Then
-                        DBCommon.SetDbValue(row, "include_report_other_data", cbInReportOtherData.Checked.ToString(), DBCommon.DBTypeEnum.dbBool)
+                        DBCommon.SetDbValue(row, "include_report_other_data", cbInReportOtherData.Checked.ToString(), DBCommon.DBTypeEnum.Boolean)
                     End If
                 Next
                 MailOutBO.Update(_mailOutDS, Nothing, Nothing)
@@ -964,8 +964,8 @@ Public Class MailInPropsForm
                         If Not String.IsNullOrEmpty(warning) Then
                             Alert.Info(Me, warning)
                         End If
-                        DBCommon.SetDbValue(linkedRow, "include_report", includeReport.ToString(), DBCommon.DBTypeEnum.dbBool)
-                        DBCommon.SetDbValue(linkedRow, "include_report_other_data", includeOtherData.ToString(), DBCommon.DBTypeEnum.dbBool)
+                        DBCommon.SetDbValue(linkedRow, "include_report", includeReport.ToString(), DBCommon.DBTypeEnum.Boolean)
+                        DBCommon.SetDbValue(linkedRow, "include_report_other_data", includeOtherData.ToString(), DBCommon.DBTypeEnum.Boolean)
                         ' Generates the outgoing's report wording only when it has none, so text
                         ' the user wrote on the outgoing is never replaced. A type_request of null
                         ' is treated as request type 0.
@@ -976,7 +976,7 @@ Public Class MailInPropsForm
                             End If
                             Dim measureText As String = MailMeasureHelper.BuildRequestText(CType(CInt(requestType), DBCommon.RequestTypeEnum), linkedRow.sender, linkedRow.document_name, RequestDescriptionBuilder.SpouseRelation.None, False, False)
                             If measureText <> MeasureTextPlaceholder Then
-                                DBCommon.SetDbValue(linkedRow, "report_string", measureText, DBCommon.DBTypeEnum.dbString)
+                                DBCommon.SetDbValue(linkedRow, "report_string", measureText, DBCommon.DBTypeEnum.String)
                             End If
                         End If
                         MailOutBO.Update(_mailOutDS, Nothing, Nothing)
@@ -985,7 +985,7 @@ Public Class MailInPropsForm
                     ' New non-reply record: the report wording is built from the stored name and
                     ' sender, for example "получено Уведомление от ФНС".
                     Dim reportText As String = String.Format("получено {0} от {1}", _mailInRow.document_name, _mailInRow.sender)
-                    DBCommon.SetDbValue(_mailInRow, "report_string", reportText, DBCommon.DBTypeEnum.dbString)
+                    DBCommon.SetDbValue(_mailInRow, "report_string", reportText, DBCommon.DBTypeEnum.String)
                 End If
             End If
         End If

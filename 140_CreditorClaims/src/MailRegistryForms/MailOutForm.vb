@@ -217,7 +217,7 @@ Public Class MailOutForm
 
         If _FindComboReply = True Then
             _mailInId = DBCommon.GuidDBValue(usageData, "mail_id")
-            linkRecipient.txtText.Text = DBCommon.StringDBValue(usageData, "sender", DBCommon.DBTypeEnum.StringType)
+            linkRecipient.txtText.Text = DBCommon.StringDBValue(usageData, "sender", DBCommon.DBTypeEnum.String)
 
             If TypeOf usageData Is MailDS.MailInRow Then
                 Dim mailInRow As MailDS.MailInRow = DirectCast(usageData, MailDS.MailInRow)
@@ -272,24 +272,24 @@ Public Class MailOutForm
                 _mailId = _envelope.mail_id
             End If
 
-            DBCommon.SetDbValue(_envelope, "manproc_id", Util.FormatGuid(_manprocId), DBCommon.DBTypeEnum.GuidType)
-            DBCommon.SetDbValue(_envelope, "mail_number", BO.MailOutBO.GetNextMailNumber(_manprocId, Nothing), DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "type_request", CStr(_docType), DBCommon.DBTypeEnum.IntType)
-            DBCommon.SetDbValue(_envelope, "document_name", _docText, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "sender", String.Empty, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "sender_address", String.Empty, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "send_date", DateTime.Now.ToShortDateString(), DBCommon.DBTypeEnum.DateType)
-            DBCommon.SetDbValue(_envelope, "receipt_date", String.Empty, DBCommon.DBTypeEnum.DateType)
-            DBCommon.SetDbValue(_envelope, "is_return", CStr(False), DBCommon.DBTypeEnum.BoolType)
-            DBCommon.SetDbValue(_envelope, "post_track_number", String.Empty, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "transaction_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.GuidType)
-            DBCommon.SetDbValue(_envelope, "include_report", CStr(False), DBCommon.DBTypeEnum.BoolType)
-            DBCommon.SetDbValue(_envelope, "include_report_other_data", CStr(False), DBCommon.DBTypeEnum.BoolType)
-            DBCommon.SetDbValue(_envelope, "notes", String.Empty, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "report_string", String.Empty, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "russian_post_comment", String.Empty, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "mail_registry_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.GuidType)
-            DBCommon.SetDbValue(_envelope, "reply_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.GuidType)
+            DBCommon.SetDbValue(_envelope, "manproc_id", Util.FormatGuid(_manprocId), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(_envelope, "mail_number", BO.MailOutBO.GetNextMailNumber(_manprocId, Nothing), DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "type_request", CStr(_docType), DBCommon.DBTypeEnum.Integer)
+            DBCommon.SetDbValue(_envelope, "document_name", _docText, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "sender", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "sender_address", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "send_date", DateTime.Now.ToShortDateString(), DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(_envelope, "receipt_date", String.Empty, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(_envelope, "is_return", CStr(False), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(_envelope, "post_track_number", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "transaction_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(_envelope, "include_report", CStr(False), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(_envelope, "include_report_other_data", CStr(False), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(_envelope, "notes", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "report_string", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "russian_post_comment", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "mail_registry_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(_envelope, "reply_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.Guid)
             _OldEnvelope.MailOut.AddMailOutRow(_envelope)
         Else
             _OldEnvelope = BO.MailOutBO.GetById(_mailId)
@@ -342,7 +342,7 @@ Public Class MailOutForm
                 _mailInId = CType(IIf(Not _envelope.Isreply_idNull, _envelope.reply_id, Guid.Empty), Guid)
             End If
 
-            DBCommon.SetDbValue(_envelope, "reply_id", Util.FormatGuid(_mailInId), DBCommon.DBTypeEnum.GuidType)
+            DBCommon.SetDbValue(_envelope, "reply_id", Util.FormatGuid(_mailInId), DBCommon.DBTypeEnum.Guid)
             _mail_outDS = BO.Mail.MailInBO.GetByManProcIdAndMailId(_manprocId, _mailInId)
             _mailIn_WithoutAnswerDS = BO.Mail.MailInBO.GetWithoutReplyByManProcIdAndMailId(_manprocId, _mailInId)
 
@@ -546,64 +546,64 @@ Public Class MailOutForm
         CalculateCalendarDays()
 
         If ValidateControls() Then
-            DBCommon.SetDbValue(_envelope, "mail_number", txtMailNumber.Text, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "type_request", CStr(comboTypeRequest.SelectedValue), DBCommon.DBTypeEnum.IntType)
-            DBCommon.SetDbValue(_envelope, "document_name", txtDocumentName.Text, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "sender", linkRecipient.txtText.Text, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "sender_address", txtDeliveryAddress.Text, DBCommon.DBTypeEnum.StringType)
+            DBCommon.SetDbValue(_envelope, "mail_number", txtMailNumber.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "type_request", CStr(comboTypeRequest.SelectedValue), DBCommon.DBTypeEnum.Integer)
+            DBCommon.SetDbValue(_envelope, "document_name", txtDocumentName.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "sender", linkRecipient.txtText.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "sender_address", txtDeliveryAddress.Text, DBCommon.DBTypeEnum.String)
 
             If Validation.ValidationContext.DateIsValid(mtbSendDate, False) Then
-                DBCommon.SetDbValue(_envelope, "send_date", mtbSendDate.Text, DBCommon.DBTypeEnum.DateType)
+                DBCommon.SetDbValue(_envelope, "send_date", mtbSendDate.Text, DBCommon.DBTypeEnum.Date)
             Else
                 _envelope.Setsend_dateNull()
             End If
 
             If Validation.ValidationContext.DateIsValid(mtbReceiptDate, False) Then
-                DBCommon.SetDbValue(_envelope, "receipt_date", mtbReceiptDate.Text, DBCommon.DBTypeEnum.DateType)
+                DBCommon.SetDbValue(_envelope, "receipt_date", mtbReceiptDate.Text, DBCommon.DBTypeEnum.Date)
             Else
-                DBCommon.SetDbValue(_envelope, "receipt_date", CType(Nothing, String), DBCommon.DBTypeEnum.DateType)
+                DBCommon.SetDbValue(_envelope, "receipt_date", CType(Nothing, String), DBCommon.DBTypeEnum.Date)
             End If
 
             If Validation.ValidationContext.DateIsValid(mtbResponseWaitingDate, False) Then
-                DBCommon.SetDbValue(_envelope, "response_waiting_date", mtbResponseWaitingDate.Text, DBCommon.DBTypeEnum.DateType)
+                DBCommon.SetDbValue(_envelope, "response_waiting_date", mtbResponseWaitingDate.Text, DBCommon.DBTypeEnum.Date)
             Else
-                DBCommon.SetDbValue(_envelope, "response_waiting_date", CType(Nothing, String), DBCommon.DBTypeEnum.DateType)
+                DBCommon.SetDbValue(_envelope, "response_waiting_date", CType(Nothing, String), DBCommon.DBTypeEnum.Date)
             End If
 
             Dim existingMailIn = CType(_replySearchControl.ComboBox.SelectedItem, SelectSearch)
 
             If existingMailIn IsNot Nothing AndAlso Not _adjoiningIncomingExists Then
-                DBCommon.SetDbValue(_envelope, "reply_id", existingMailIn.Item("mail_id").ToString(), DBCommon.DBTypeEnum.GuidType)
+                DBCommon.SetDbValue(_envelope, "reply_id", existingMailIn.Item("mail_id").ToString(), DBCommon.DBTypeEnum.Guid)
             Else
-                DBCommon.SetDbValue(_envelope, "reply_id", CType(Nothing, String), DBCommon.DBTypeEnum.GuidType)
+                DBCommon.SetDbValue(_envelope, "reply_id", CType(Nothing, String), DBCommon.DBTypeEnum.Guid)
             End If
 
-            DBCommon.SetDbValue(_envelope, "is_return", cbReturn.Checked.ToString(), DBCommon.DBTypeEnum.BoolType)
-            DBCommon.SetDbValue(_envelope, "post_track_number", txtPostTrackNumber.Text, DBCommon.DBTypeEnum.StringType)
-            DBCommon.SetDbValue(_envelope, "include_report", cbInReportMeasures.Checked.ToString(), DBCommon.DBTypeEnum.BoolType)
-            DBCommon.SetDbValue(_envelope, "include_report_other_data", cbInReportOtherData.Checked.ToString(), DBCommon.DBTypeEnum.BoolType)
-            DBCommon.SetDbValue(_envelope, "include_report_applications", cbInReportApplications.Checked.ToString(), DBCommon.DBTypeEnum.BoolType)
+            DBCommon.SetDbValue(_envelope, "is_return", cbReturn.Checked.ToString(), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(_envelope, "post_track_number", txtPostTrackNumber.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_envelope, "include_report", cbInReportMeasures.Checked.ToString(), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(_envelope, "include_report_other_data", cbInReportOtherData.Checked.ToString(), DBCommon.DBTypeEnum.Boolean)
+            DBCommon.SetDbValue(_envelope, "include_report_applications", cbInReportApplications.Checked.ToString(), DBCommon.DBTypeEnum.Boolean)
 
             If txtNotes.Text = NotesDefaultText Then
-                DBCommon.SetDbValue(_envelope, "notes", String.Empty, DBCommon.DBTypeEnum.StringType)
+                DBCommon.SetDbValue(_envelope, "notes", String.Empty, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(_envelope, "notes", txtNotes.Text, DBCommon.DBTypeEnum.StringType)
+                DBCommon.SetDbValue(_envelope, "notes", txtNotes.Text, DBCommon.DBTypeEnum.String)
             End If
 
             If txtMeasureText.Text = TextsComponentDefaultText Then
-                DBCommon.SetDbValue(_envelope, "report_string", String.Empty, DBCommon.DBTypeEnum.StringType)
+                DBCommon.SetDbValue(_envelope, "report_string", String.Empty, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(_envelope, "report_string", txtMeasureText.Text, DBCommon.DBTypeEnum.StringType)
+                DBCommon.SetDbValue(_envelope, "report_string", txtMeasureText.Text, DBCommon.DBTypeEnum.String)
             End If
 
             If txtMailOutComment.Text = MailOutCommentDefaultText Then
-                DBCommon.SetDbValue(_envelope, "russian_post_comment", String.Empty, DBCommon.DBTypeEnum.StringType)
+                DBCommon.SetDbValue(_envelope, "russian_post_comment", String.Empty, DBCommon.DBTypeEnum.String)
             Else
-                DBCommon.SetDbValue(_envelope, "russian_post_comment", txtMailOutComment.Text, DBCommon.DBTypeEnum.StringType)
+                DBCommon.SetDbValue(_envelope, "russian_post_comment", txtMailOutComment.Text, DBCommon.DBTypeEnum.String)
             End If
 
-            DBCommon.SetDbValue(_envelope, "declared_amount", txtDeclaredAmount.Text.Replace(".", ","), DBCommon.DBTypeEnum.DecimalType)
-            DBCommon.SetDbValue(_envelope, "type_envelope", cmbTypeEnvelope.SelectedValue.ToString(), DBCommon.DBTypeEnum.StringType)
+            DBCommon.SetDbValue(_envelope, "declared_amount", txtDeclaredAmount.Text.Replace(".", ","), DBCommon.DBTypeEnum.Decimal)
+            DBCommon.SetDbValue(_envelope, "type_envelope", cmbTypeEnvelope.SelectedValue.ToString(), DBCommon.DBTypeEnum.String)
 
             Settings.[Instance].AMailRegistryTypeEnvelope = _envelope.type_envelope
 
@@ -888,7 +888,7 @@ Public Class MailOutForm
                 End If
 
                 If mailInRow IsNot Nothing Then
-                    DBCommon.SetDbValue(mailInRow, "include_report_other_data", cbInReportOtherData.Checked.ToString, DBCommon.DBTypeEnum.BoolType)
+                    DBCommon.SetDbValue(mailInRow, "include_report_other_data", cbInReportOtherData.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
                     If String.IsNullOrEmpty(mailInRow.report_string) Then
                         Dim stringReportComponent = String.Empty
 
@@ -917,7 +917,7 @@ Public Class MailOutForm
                         End If
 
                         If Not String.IsNullOrEmpty(stringReportComponent) Then
-                            DBCommon.SetDbValue(mailInRow, "report_string", stringReportComponent, DBCommon.DBTypeEnum.StringType)
+                            DBCommon.SetDbValue(mailInRow, "report_string", stringReportComponent, DBCommon.DBTypeEnum.String)
                         End If
                     End If
                     BO.Mail.MailInBO.Update(_mail_outDS, Nothing)
@@ -969,8 +969,8 @@ Public Class MailOutForm
                     End If
 
                     For Each adjoiningNotInReportIncoming In adjoiningNotInReportIncomings
-                        DBCommon.SetDbValue(adjoiningNotInReportIncoming, "include_report", cbInReportMeasures.Checked.ToString, DBCommon.DBTypeEnum.BoolType)
-                        DBCommon.SetDbValue(adjoiningNotInReportIncoming, "include_report_other_data", cbInReportOtherData.Checked.ToString, DBCommon.DBTypeEnum.BoolType)
+                        DBCommon.SetDbValue(adjoiningNotInReportIncoming, "include_report", cbInReportMeasures.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
+                        DBCommon.SetDbValue(adjoiningNotInReportIncoming, "include_report_other_data", cbInReportOtherData.Checked.ToString, DBCommon.DBTypeEnum.Boolean)
                     Next
 
                     BO.Mail.MailInBO.Update(_mail_outDS, Nothing)

@@ -103,8 +103,8 @@ Public Class MailPropertiesForm
                 Case 5
                     nextNumber = BO.MailOtherBO.GetNextMailNumber(_manProcId)
             End Select
-            DBCommon.SetDbValue(_row, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.AHFGuidType)
-            DBCommon.SetDbValue(_row, "mail_number", nextNumber, DBCommon.DBTypeEnum.AHFStringType)
+            DBCommon.SetDbValue(_row, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(_row, "mail_number", nextNumber, DBCommon.DBTypeEnum.String)
             _dataSet.MailOther.AddMailOtherRow(_row)
 
         Else
@@ -198,11 +198,11 @@ Public Class MailPropertiesForm
 
         End Select
 
-        txtMailNumber.Text = DBCommon.StringDBValue(_row, "mail_number", DBCommon.DBTypeEnum.AHFStringType)
-        txtDocumentName.Text = DBCommon.StringDBValue(_row, "document_name", DBCommon.DBTypeEnum.AHFStringType)
-        txtAmount.Text = DBCommon.StringDBValue(_row, "summ", DBCommon.DBTypeEnum.AHFDecimalType)
-        txtNotes.Text = DBCommon.StringDBValue(_row, "notes", DBCommon.DBTypeEnum.AHFStringType)
-        linkRecipient.txtText.Text = DBCommon.StringDBValue(_row, "contact_name", DBCommon.DBTypeEnum.AHFStringType)
+        txtMailNumber.Text = DBCommon.StringDBValue(_row, "mail_number", DBCommon.DBTypeEnum.String)
+        txtDocumentName.Text = DBCommon.StringDBValue(_row, "document_name", DBCommon.DBTypeEnum.String)
+        txtAmount.Text = DBCommon.StringDBValue(_row, "summ", DBCommon.DBTypeEnum.Decimal)
+        txtNotes.Text = DBCommon.StringDBValue(_row, "notes", DBCommon.DBTypeEnum.String)
+        linkRecipient.txtText.Text = DBCommon.StringDBValue(_row, "contact_name", DBCommon.DBTypeEnum.String)
         If _row.Issend_dateNull() Then
             mtbSendDate.Text = String.Empty
         Else
@@ -358,20 +358,20 @@ Public Class MailPropertiesForm
         ' Fields are written only when the form validates. Otherwise the row keeps its old values.
         If ValidateForm() = True Then
 
-            DBCommon.SetDbValue(_row, "mail_number", txtMailNumber.Text, DBCommon.DBTypeEnum.AHFStringType)
-            DBCommon.SetDbValue(_row, "document_name", txtDocumentName.Text, DBCommon.DBTypeEnum.AHFStringType)
+            DBCommon.SetDbValue(_row, "mail_number", txtMailNumber.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_row, "document_name", txtDocumentName.Text, DBCommon.DBTypeEnum.String)
 
-            DBCommon.SetDbValue(_row, "contact_name", linkRecipient.txtText.Text, DBCommon.DBTypeEnum.AHFStringType)
+            DBCommon.SetDbValue(_row, "contact_name", linkRecipient.txtText.Text, DBCommon.DBTypeEnum.String)
             ' An invalid or empty date is stored as null rather than as text.
             If ValidationContext.DateIsValid(mtbSendDate, False) Then
-                DBCommon.SetDbValue(_row, "send_date", mtbSendDate.Text, DBCommon.DBTypeEnum.AHFDateTimeType)
+                DBCommon.SetDbValue(_row, "send_date", mtbSendDate.Text, DBCommon.DBTypeEnum.DateTime)
             Else
-                DBCommon.SetDbValue(_row, "send_date", Nothing, DBCommon.DBTypeEnum.AHFDateTimeType)
+                DBCommon.SetDbValue(_row, "send_date", Nothing, DBCommon.DBTypeEnum.DateTime)
             End If
 
-            DBCommon.SetDbValue(_row, "summ", txtAmount.Text, DBCommon.DBTypeEnum.AHFCurrencyType)
-            DBCommon.SetDbValue(_row, "notes", txtNotes.Text, DBCommon.DBTypeEnum.AHFStringType)
-            DBCommon.SetDbValue(_row, "document_type", _mailType, DBCommon.DBTypeEnum.AHFIntegerType)
+            DBCommon.SetDbValue(_row, "summ", txtAmount.Text, DBCommon.DBTypeEnum.Currency)
+            DBCommon.SetDbValue(_row, "notes", txtNotes.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(_row, "document_type", _mailType, DBCommon.DBTypeEnum.Integer)
         End If
     End Sub
 
@@ -564,7 +564,7 @@ Public Class MailPropertiesForm
         ' An amount is compared only when one is stored. An amount entered on a record without one
         ' is not described.
         If (Not _row.IssummNull) Then
-            If (DBCommon.StringDBValue(_row, "summ", DBCommon.DBTypeEnum.AHFDecimalType).Equals(txtAmount.Text)) Then
+            If (DBCommon.StringDBValue(_row, "summ", DBCommon.DBTypeEnum.Decimal).Equals(txtAmount.Text)) Then
                 description &= ", сумма " & txtAmount.Text
             Else
                 description &= ", изменене сумма с " & _row.summ & " на " & txtAmount.Text

@@ -307,7 +307,7 @@ Namespace MailRegistryForms
             ' A null id is replaced by Guid.Empty, so later code can compare against Guid.Empty
             ' without a null check.
             If _currentRegistryRow.Istransaction_idNull Then
-                DBCommon.SetDbValue(_currentRegistryRow, "transaction_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.guid)
+                DBCommon.SetDbValue(_currentRegistryRow, "transaction_id", Util.FormatGuid(Guid.Empty), DBCommon.DBTypeEnum.Guid)
                 linkPostTransaction.Text = commitedMailOperationName
             Else
                 If _currentRegistryRow.transaction_id = Guid.Empty Then
@@ -660,7 +660,7 @@ Namespace MailRegistryForms
                 Dim mailCount As List(Of MailOutDS.MailOutRow) =
                         (From row As MailOutDS.MailOutRow In _mailOutDataSet.MailOut
                          Where row.RowState <> DataRowState.Deleted).ToList
-                DBCommon.SetDbValue(_currentRegistryRow, "mail_count", CStr(mailCount.Count), DBCommon.DBTypeEnum.dstring)
+                DBCommon.SetDbValue(_currentRegistryRow, "mail_count", CStr(mailCount.Count), DBCommon.DBTypeEnum.String)
                 DBCommon.SetDbValue(_currentRegistryRow, "type_notification", GetNoticeTypeValue())
                 DBCommon.SetDbValue(_currentRegistryRow, "type_payment", cmbTypePayment.SelectedValue.ToString)
                 DBCommon.SetDbValue(_currentRegistryRow, "no_return", CStr(CShort(GetNoReturnValue())), CType(11, DBCommon.DBTypeEnum))

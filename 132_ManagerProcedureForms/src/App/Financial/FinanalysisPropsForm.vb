@@ -381,11 +381,11 @@ Partial Public Class FinanalysisPropsForm
                 Dim _dataFinanalize = _finanalizDs.Finanaliz(0)
 
                 DBCommon.SetDbValue(_dataFinanalize, "name", Me.txtName.Text, DBCommon.DBTypeEnum.String)
-                DBCommon.SetDbValue(_dataFinanalize, "date_created", mtbDateCreated.Text, DBCommon.DBTypeEnum.DateEmplFormat)
-                DBCommon.SetDbValue(_dataFinanalize, "date_start", mtbDateStart.Text, DBCommon.DBTypeEnum.DateEmplFormat)
-                DBCommon.SetDbValue(_dataFinanalize, "date_finish", mtbDateFinish.Text, DBCommon.DBTypeEnum.DateEmplFormat)
+                DBCommon.SetDbValue(_dataFinanalize, "date_created", mtbDateCreated.Text, DBCommon.DBTypeEnum.Date)
+                DBCommon.SetDbValue(_dataFinanalize, "date_start", mtbDateStart.Text, DBCommon.DBTypeEnum.Date)
+                DBCommon.SetDbValue(_dataFinanalize, "date_finish", mtbDateFinish.Text, DBCommon.DBTypeEnum.Date)
                 ' The combo index, 0 to 3, is stored, not the number of quarters.
-                DBCommon.SetDbValue(_dataFinanalize, "step", CStr(comboStep.SelectedIndex), DBCommon.DBTypeEnum.Int)
+                DBCommon.SetDbValue(_dataFinanalize, "step", CStr(comboStep.SelectedIndex), DBCommon.DBTypeEnum.Integer)
                 DBCommon.SetDbValue(_dataFinanalize, "unit", Me.cbUnit.Text, DBCommon.DBTypeEnum.String)
                 DBCommon.SetDbValue(_dataFinanalize, "active", CStr(cbActive.Checked), DBCommon.DBTypeEnum.Boolean)
                 DBCommon.SetDbValue(_dataFinanalize, "autocompute", CStr(RefinanceDocLoad), DBCommon.DBTypeEnum.Boolean)

@@ -554,7 +554,7 @@ Public Class MailOutController2
             Dim mailDataSet As MailOutDS = MailOutBO.GetById(mailOutId)
             Dim curRow As MailOutDS.MailOutRow = mailDataSet.MailOut.FindBymail_id(mailOutId)
 
-            DBCommon.SetDbValue(curRow, "russian_post_comment", newtext, DBCommon.DBTypeEnum.TEXT)
+            DBCommon.SetDbValue(curRow, "russian_post_comment", newtext, DBCommon.DBTypeEnum.String)
 
             MailOutBO.Update(mailDataSet, Nothing, Nothing)
         Catch ex As Exception
@@ -869,16 +869,16 @@ Public Class MailOutController2
             Dim row = MailRegistryBO.NewMailRegistryRow(mr_DS)
             Dim nextRegNumber As Long = MailRegistryBO.GetNextRegistryNumber(AMAState.ManProcId)
             DBCommon.SetDbValue(row, "registry_name", "Реестр исходящей корреспонденции",
-                                DBCommon.DBTypeEnum.TEXT)
+                                DBCommon.DBTypeEnum.String)
             DBCommon.SetDbValue(row, "registry_number", nextRegNumber,
-                                DBCommon.DBTypeEnum.INTEGER)
-            DBCommon.SetDbValue(row, "send_date", Now.Date, DBCommon.DBTypeEnum.DATE)
-            DBCommon.SetDbValue(row, "notes", String.Empty, DBCommon.DBTypeEnum.TEXT)
+                                DBCommon.DBTypeEnum.Integer)
+            DBCommon.SetDbValue(row, "send_date", Now.Date, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(row, "notes", String.Empty, DBCommon.DBTypeEnum.String)
             ' The letter count covers only the newly added rows, not the whole selection.
             DBCommon.SetDbValue(row, "mail_count", mailout_records.Count,
-                                DBCommon.DBTypeEnum.INTEGER)
+                                DBCommon.DBTypeEnum.Integer)
             DBCommon.SetDbValue(row, "manproc_id", Util.FormatGuid(AMAState.ManProcId),
-                                DBCommon.DBTypeEnum.GUID)
+                                DBCommon.DBTypeEnum.Guid)
             AccessInspector.SetRowAuthor(row, WorkspaceState.CurrentUser, True, WorkspaceState.CurrentUser)
 
             mr_DS.MailRegistry.AddMailRegistryRow(row)

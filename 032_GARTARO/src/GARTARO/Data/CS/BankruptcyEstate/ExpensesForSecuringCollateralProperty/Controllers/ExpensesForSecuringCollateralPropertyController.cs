@@ -248,7 +248,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
                             newAccountTransaction,
                             "amount",
                             "-" + sumPaid.ToString(),
-                            DBCommon.DBTypeEnum.Numeric);
+                            DBCommon.DBTypeEnum.Decimal);
                         newAccountTransaction.payment_date = paidDate;
                         newAccountTransaction.transaction_id = Guid.NewGuid();
 
@@ -365,7 +365,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
                                         DBCommon.SetDbValue(newAccountTransaction,
                                             "amount",
                                             claimRow.Amount.ToString(),
-                                            DBCommon.DBTypeEnum.Numeric);
+                                            DBCommon.DBTypeEnum.Decimal);
 
                                         if (accForOtherDistributionAccount != null)
                                             newAccountTransaction.account_id = accForOtherDistributionAccount.account_id;
