@@ -332,7 +332,7 @@ Public Class MasterDialogs
 
                     ' An individual is addressed by full name in the dative. Any other contact
                     ' type gets "Руководителю" followed by the name in the genitive.
-                    If director.type_id = DBCommon.GetGuid(DBCommon.ContactType.Физическое_лицо) Then
+                    If director.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
                         SetRowValue(dr1, StringUtils.GetTextToPadezh(director.ContactFullName, Declension.Padezh.Дательный))
                     Else
                         SetRowValue(dr1, "Руководителю " + StringUtils.GetTextToPadezh(director.ContactFullName, Declension.Padezh.Родительный))
@@ -724,9 +724,9 @@ Public Class MasterDialogs
 
                 If cds.Contact.Any Then
                     Dim row As ContactDS.ContactRow = cds.Contact(0)
-                    If row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Банк) Then
+                    If row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                         SetRowValue(dr1, ContactBO.GetContactPostAddressFromRow(row))
-                    ElseIf Not row.IsfirstnameNull AndAlso row.type_id <> DBCommon.GetGuid(DBCommon.ContactType.Физическое_лицо) Then
+                    ElseIf Not row.IsfirstnameNull AndAlso row.type_id <> DBCommon.GetGuid(DBCommon.ContactType.Person) Then
                         If Regex.IsMatch(row.firstname, "^\d{9}$") Then
                             SetRowValue(dr1, ContactBO.GetContactPostAddressFromRow(row))
                         Else

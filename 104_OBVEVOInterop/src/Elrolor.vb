@@ -211,7 +211,7 @@ Namespace OBVEVO.Interop
                     ' into its name parts before the type is set.
                     If creditorStatement.CreditorIsOrganization Then
                         contact.lastname = creditorStatement.CreditorName
-                        contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Organization)
+                        contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
                         contact.ContactFullName = creditorStatement.CreditorName
                     Else
                         Controller.CreditorClaim.ReceivingClaimMessageControllerForClaimStatement.FillContactRowBySplittedFIO(creditorStatement.CreditorName, contact)

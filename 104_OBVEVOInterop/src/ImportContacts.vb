@@ -130,14 +130,14 @@ Public Class ContactsHome
     ''' </summary>
     Function AddLegalPerson(tr As OBVEVO.Common.CS.BLL.ITransaction) As Subjects.ILegalPerson Implements Subjects.IESHome.AddLegalPerson
         Dim row As ContactDS.ContactRow = BO.ContactBO.NewContactRow(ContactData)
-        row.type_id = DBCommon.GetGuid(DBCommon.ContactType.LEGALPERSON)
+        row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
         ContactData.Contact.AddContactRow(row)
         Return New LegalPerson(row)
     End Function
 
     Function AddNaturalPerson(tr As OBVEVO.Common.CS.BLL.ITransaction) As Subjects.INaturalPerson Implements Subjects.IESHome.AddNaturalPerson
         Dim row As ContactDS.ContactRow = BO.ContactBO.NewContactRow(ContactData)
-        row.type_id = DBCommon.GetGuid(DBCommon.ContactType.NATURALPERSON)
+        row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
         ContactData.Contact.AddContactRow(row)
         Return New NaturalPerson(row)
     End Function

@@ -196,7 +196,7 @@ end2:
         Dim sb As New System.Text.StringBuilder
 
         AppendField("Наименование (Ф.И.О.)", BO.ContactBO.GetFullName(contact), sb, 1)
-        AppendField("Тип кредитора", IIf(contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Physical), "Физическое лицо", "Юридическое лицо"), sb, 1)
+        AppendField("Тип кредитора", IIf(contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person), "Физическое лицо", "Юридическое лицо"), sb, 1)
 
         Dim value As String
         If contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company) Then
@@ -338,7 +338,7 @@ end2:
         Dim result As New System.Text.StringBuilder
 
         If (importdata.PassportData <> String.Empty) AndAlso (importdata.PassportData.Length > 6) Then
-            contactrow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Physical)
+            contactrow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
         Else
             contactrow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
         End If

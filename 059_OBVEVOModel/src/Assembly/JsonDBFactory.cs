@@ -169,7 +169,7 @@ namespace OBVEVO.Model.Assembly
 			{
 				ContactDS newSRO = new ContactDS();
 				ContactDS.ContactRow contactNew = ContactBO.NewContactRow(newSRO);
-				contactNew.type_id = DBCommon.GetGuid(DBCommon.ContactType.SRO);
+				contactNew.type_id = DBCommon.GetGuid(DBCommon.ContactType.SelfRegulatoryOrganization);
 				contactNew.lastname = manager.memberof;
 				contactNew.inn = manager.sro_inn;
 				contactNew.ogrn = manager.sro_ogrn;

@@ -29,7 +29,7 @@ namespace DomainExtensions
             {
                 // A contact counts as an individual only when type_id equals the Individual
                 // contact type guid.
-                this.IsPhysical = contactRow.type_id == OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Individual);
+                this.IsPhysical = contactRow.type_id == OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Person);
 
                 if (IsPhysical)
                 {

@@ -473,7 +473,7 @@ namespace Interop.Elrolor.Controller
         {
             StringBuilder builder = new StringBuilder();
             string fio;
-            if (claim.ContactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Fizik))
+            if (claim.ContactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person))
             {
                 fio = StringUtils.FullName(claim.ContactRow.IsfirstnameNull() ? string.Empty : claim.ContactRow.firstname,
                                                                           claim.ContactRow.IsmiddlenameNull() ? string.Empty : claim.ContactRow.middlename,

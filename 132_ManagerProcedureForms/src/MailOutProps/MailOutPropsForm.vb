@@ -1118,7 +1118,7 @@ Partial Public Class MailOutPropsForm
                                 ' Contacts of type ContactTypeFL get the sender passed through
                                 ' GetTextToPadezh with Padezh.Vinitel_padezh. Other contact types
                                 ' get the name as stored.
-                                If mailFrom.Contact(0).type_id = DBCommon.GetGuid(DBCommon.ContactType.ContactTypeFL) Then
+                                If mailFrom.Contact(0).type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
                                     text = GetStrEvent2(docName, sender)
                                 Else
                                     text = GetStrEvent3(docName, sender)

@@ -338,7 +338,7 @@ Partial Public Class AccountTransactionForm
                 row.a_address = found.address
                 row.a_address2 = found.addressf
                 row.region2 = found.region
-                row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Organization)
+                row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
                 contacts.Contact.AddContactRow(row)
                 Try
                     ContactBO.Create(contacts, Nothing)
@@ -378,7 +378,7 @@ Partial Public Class AccountTransactionForm
             row.a_address2 = postContact.addressf
             row.city = postContact.city
             row.city2 = postContact.city
-            row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Organization)
+            row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
             contacts.Contact.AddContactRow(row)
             Try
                 ContactBO.Create(contacts, Nothing)

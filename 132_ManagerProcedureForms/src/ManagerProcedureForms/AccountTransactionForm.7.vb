@@ -63,7 +63,7 @@ Partial Public Class AccountTransactionForm
       Me.EnsureCreditorRegistryEntry(claimRow, tmpRowContact.contact_id, claimRegistryDs)
 
       Dim contactName As String
-      If tmpRowContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Persona) Then
+      If tmpRowContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
         contactName = tmpRowContact.lastname + IIf(String.IsNullOrEmpty(tmpRowContact.firstname), "", " " + tmpRowContact.firstname) +
                          IIf(String.IsNullOrEmpty(tmpRowContact.middlename), "", " " + tmpRowContact.middlename)
       Else

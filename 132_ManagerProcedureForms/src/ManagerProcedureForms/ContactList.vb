@@ -82,7 +82,7 @@ Public Class ContactList
             ' A 10-character INN makes the record a legal entity, whatever type this list was
             ' opened with.
             If Not _row.IsinnNull AndAlso _row.inn.Length = 10 Then
-                _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.ЮридическоеЛицо)
+                _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
             Else
                 _row.type_id = DBCommon.GetGuid(_contactType)
             End If
@@ -103,9 +103,9 @@ Public Class ContactList
             ' Person-like types need both lastname and firstname, or the editor is forced open.
             ' For banks, firstname holds the BIK and middlename the correspondent account.
             ' Firstname is assigned here only for banks.
-            If _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.ФизическоеЛицо) OrElse _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Банк) _
+            If _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) OrElse _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) _
                 OrElse _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.ИндивидуальныйПредприниматель) Then
-                If _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Банк) Then
+                If _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                     _row.middlename = Contact.bank_korrschet
                     _row.firstname = Contact.bank_bik
                 End If

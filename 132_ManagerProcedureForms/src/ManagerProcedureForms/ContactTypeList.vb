@@ -25,12 +25,12 @@ Public Class ContactTypeList
         ' Sets the register search category that matches the type. Types not listed here leave the
         ' search settings unchanged.
         Select Case contactType
-            Case DBCommon.ContactType.Другое
+            Case DBCommon.ContactType.Other
                 Analytics.SearchInAnalytics = True
             Case DBCommon.ContactType.ИндивидуальныйПредприниматель
                 Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Предприятие.ToString
                 Analytics.SearchInAnalytics = True
-            Case DBCommon.ContactType.Банк
+            Case DBCommon.ContactType.Bank
                 Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Банк.ToString
                 Analytics.SearchInAnalytics = True
 
@@ -117,8 +117,8 @@ Public Class ContactTypeList
             ' Persons and banks need both lastname and firstname, or the editor is forced open.
             ' For banks, firstname holds the BIK and middlename the correspondent account. Other
             ' types, including ИП, need only lastname.
-            If _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.ФизическоеЛицо) OrElse _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Банк) Then
-                If _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Банк) Then
+            If _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) OrElse _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
+                If _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                     _row.middlename = contact.bank_korrschet
                     _row.firstname = contact.bank_bik
                 End If

@@ -218,9 +218,9 @@ Namespace ManagerProcedureForms
                     result = "court"
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.COMPANY)
                     result = "company"
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.PRESS_OFFICE)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Press)
                     result = "press"
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.ANOTHER)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Other)
                     result = "other"
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.BANK)
                     result = "bank"
@@ -228,7 +228,7 @@ Namespace ManagerProcedureForms
                     result = "tax"
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.COMMISSIONER)
                     result = "commissioner"
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.SELF_CONTROLLED_ORG)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.SelfRegulatoryOrganization)
                     result = "selfControl"
                 Case Else
                     result = "natural"
@@ -670,9 +670,9 @@ Namespace ManagerProcedureForms
                 Case "company"
                     result = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.COMPANY)
                 Case "press"
-                    result = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.PRESS_OFFICE)
+                    result = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Press)
                 Case "other"
-                    result = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.ANOTHER)
+                    result = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Other)
                 Case "bank"
                     result = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.BANK)
                 Case "tax"
@@ -680,7 +680,7 @@ Namespace ManagerProcedureForms
                 Case "commissioner"
                     result = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.COMMISSIONER)
                 Case "selfControl"
-                    result = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.SELF_CONTROLLED_ORG)
+                    result = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.SelfRegulatoryOrganization)
                 Case Else ' "natural"
                     result = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.PERSON)
             End Select

@@ -948,7 +948,7 @@ Partial Public Class CreditorsNotificationForm
 
     Private Function ConvertContactRowToContactSearchResult(row As ContactDS.ContactRow) As ContactSearchResult
 
-        Dim isIndivid = (row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Individ))
+        Dim isIndivid = (row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person))
         Dim result As ContactSearchResult = CreditorMapper.BuildContactSearchResult(row, False)
         ' The correspondence address falls back to the actual address.
         If String.IsNullOrEmpty(result.СorrespondenceAddress) Then

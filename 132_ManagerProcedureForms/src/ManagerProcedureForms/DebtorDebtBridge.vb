@@ -142,7 +142,7 @@ Namespace ManagerProcedureForms
                 row.region2 = contact.region
                 row.a_address = contact.address
                 row.a_address2 = contact.addressf
-                row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Organization)
+                row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
                 Dim title As String
                 ' The short title wins. The full title is used only when stitle is empty, and the
                 ' same value goes into both lastname and ContactFullName.

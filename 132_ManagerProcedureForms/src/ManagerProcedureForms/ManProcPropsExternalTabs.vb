@@ -323,7 +323,7 @@ Namespace ManagerProcedureForms
 
         Public Function FindJudgesByName(name As String) As String Implements IManagerProcedurePropsMainTabExternal(Of ManProcGeneralTab).FindJudgesByName
             ' Same as the declarant search, but only contacts of the judge type.
-            Dim ds = ContactBO.FindContactByNameAndType(name, DBCommon.GetGuid(DBCommon.ContactType.Judge), 10)
+            Dim ds = ContactBO.FindContactByNameAndType(name, DBCommon.GetGuid(DBCommon.ContactType.Court), 10)
             Dim ans As New List(Of Object)
             For Each r In ds.Contact
                 ans.Add(New ManProcContact() With {

@@ -29,14 +29,14 @@ Public Class LookupFilterRegistry
         Lookup.LFilters.CreditorsTT = New RttCreditorRegistry
 
         Lookup.LFilters.ContactsPerson = New ContactTypeList("Физические лица", DBCommon.ContactType.Person)
-        Lookup.LFilters.ContactsJudg = New ContactTypeList("Суды", DBCommon.ContactType.Judg)
+        Lookup.LFilters.ContactsJudg = New ContactTypeList("Суды", DBCommon.ContactType.Court)
         Lookup.LFilters.ContactsCompany = New ContactTypeList("Организации", DBCommon.ContactType.Company)
-        Lookup.LFilters.ContactsPress = New ContactTypeList("Печатные органы", DBCommon.ContactType.Pres)
+        Lookup.LFilters.ContactsPress = New ContactTypeList("Печатные органы", DBCommon.ContactType.Press)
         Lookup.LFilters.ContactsOther = New ContactTypeList("Фискальные органы", DBCommon.ContactType.Other)
         Lookup.LFilters.ContactsBank = New ContactTypeList("Кредитные организации", DBCommon.ContactType.Bank)
         Lookup.LFilters.ContactsTax = New ContactTypeList("Налоговые органы", DBCommon.ContactType.Tax)
         Lookup.LFilters.ContactsCommissioner = New ContactTypeList("Уполномоченные органы", DBCommon.ContactType.Commissioner)
-        Lookup.LFilters.ContactsSelfControl = New ContactTypeList("СРО", DBCommon.ContactType.SRO)
+        Lookup.LFilters.ContactsSelfControl = New ContactTypeList("СРО", DBCommon.ContactType.SelfRegulatoryOrganization)
         Lookup.LFilters.CategoriesExpences = New AccountCategoryList("Виды расходов", "E")
         Lookup.LFilters.CategoriesIncomes = New AccountCategoryList("Виды доходов", "I")
         Lookup.LFilters.CategoriesDebits = New AccountCategoryList("Цели расходов", "D")

@@ -660,7 +660,7 @@ Public Class PersonalItemPage
     Public Function GetBanks() As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.PersonalItem.IExternalPersonalItem.GetBanks
         Dim data = ContactBO.GetNotPhysical(Guid.Empty).Contact
         ' Only contacts whose type is credit organization are offered as banks.
-        Dim bankList = data.Where(Function(contact) contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Credit_Organizations)).Select(AddressOf CreditorClaims.ContactMapper.CreateBankSearchResult)
+        Dim bankList = data.Where(Function(contact) contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank)).Select(AddressOf CreditorClaims.ContactMapper.CreateBankSearchResult)
         Return JsonConvert.SerializeObject(bankList)
     End Function
 

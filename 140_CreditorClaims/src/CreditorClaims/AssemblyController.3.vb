@@ -194,7 +194,7 @@ Namespace CreditorClaims
 					If contactDS.Contact.Count > 0 Then
 						Dim contactRow = contactDS.Contact(0)
 						Dim fio As String = String.Empty
-						If contactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Физическое_лицо) Then
+						If contactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
 							fio = OBVEVO.Data.BO.ContactBO.GetFullName(contactRow)
 						Else
 							' Organisations use the short name, or lastname when it is empty.
@@ -366,7 +366,7 @@ Namespace CreditorClaims
 			Return fioFromProcedureMember
 		End Function
 		Private Function MapContactSearchResult(ueInfoText As ContactDS.ContactRow) As OBVEVO.Domain.Search.ContactSearchResult
-			Dim isPhysical = ueInfoText.type_id = DBCommon.GetGuid(DBCommon.ContactType.Физическое_лицо)
+			Dim isPhysical = ueInfoText.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
 			Dim result = CType(ContactMapper.CreateContactSearchResult(ueInfoText, False), OBVEVO.Domain.Search.ContactSearchResult)
 			' An empty correspondence address falls back to AddressF.
 			If String.IsNullOrEmpty(result.СorrespondenceAddress) Then result.СorrespondenceAddress = result.AddressF

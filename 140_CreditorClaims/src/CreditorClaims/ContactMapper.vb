@@ -35,7 +35,7 @@ Namespace CreditorClaims
         Public Shared Function CreateCreditor(организация As ContactRow, Optional rek As CreditorRegistryRow = Nothing) As Кредитор
             Dim withoutRegistry As Boolean = rek Is Nothing
             Dim creditor As Кредитор = Nothing
-            If организация.type_id = DbCommon.GetGuid(DbCommon.ContactType.fl) Then
+            If организация.type_id = DbCommon.GetGuid(DbCommon.ContactType.Person) Then
                 ' The same flag is passed twice. Without a registry row, the address and the bank
                 ' details both come from the contact row. With a registry row, the bank details
                 ' come from the registry and the address is set below.
@@ -212,7 +212,7 @@ Namespace CreditorClaims
                 Return ("tax")
             ElseIf (Type_system_id_name = DbCommon.GetGuid(DbCommon.ContactType.commissioner)) Then
                 Return ("commissioner")
-            ElseIf (Type_system_id_name = DbCommon.GetGuid(DbCommon.ContactType.selfControl)) Then
+            ElseIf (Type_system_id_name = DbCommon.GetGuid(DbCommon.ContactType.SelfRegulatoryOrganization)) Then
                 Return ("selfControl")
             Else
                 Return ("natural")
@@ -258,7 +258,7 @@ Namespace CreditorClaims
             Dim first_name As String
             Dim last_name As String
             Dim middle_name As String
-            If (организация.type_id = DbCommon.GetGuid(DbCommon.ContactType.fl)) Then
+            If (организация.type_id = DbCommon.GetGuid(DbCommon.ContactType.Person)) Then
                 first_name = String.Empty
                 last_name = String.Empty
                 middle_name = String.Empty
@@ -607,16 +607,16 @@ Namespace CreditorClaims
                 Case "commissioner"
                     Return DbCommon.GetGuid(DbCommon.ContactType.commissioner)
                 Case "selfControl"
-                    Return DbCommon.GetGuid(DbCommon.ContactType.selfControl)
+                    Return DbCommon.GetGuid(DbCommon.ContactType.SelfRegulatoryOrganization)
                 ' Unknown titles, "natural" included, map to the fl type, mirroring the fallback
                 ' in GetContactTypeName.
                 Case Else
-                    Return DbCommon.GetGuid(DbCommon.ContactType.fl)
+                    Return DbCommon.GetGuid(DbCommon.ContactType.Person)
             End Select
         End Function
 
         Private Shared Sub UpdateNaturalContact(ByRef организация As ContactRow, кредитор As КредиторФЛ)
-            организация.type_id = DbCommon.GetGuid(DbCommon.ContactType.fl)
+            организация.type_id = DbCommon.GetGuid(DbCommon.ContactType.Person)
             организация.lastname = кредитор.Фамилия
             организация.firstname = кредитор.Имя
             организация.middlename = кредитор.Отчество

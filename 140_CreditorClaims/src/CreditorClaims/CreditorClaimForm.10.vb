@@ -553,7 +553,7 @@ Partial Public Class CreditorClaimForm
                     End If
                 End If
             ElseIf contactFromUser IsNot Nothing Then
-                If contactFromUser.type_id = DBCommon.GetGuid(DBCommon.ContactType.TYPE_person) Then
+                If contactFromUser.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
                     ' Copies only when the user entered some passport data and the stored record
                     ' has none. Null user fields are skipped, so the stored record gets only the
                     ' parts the user filled.

@@ -368,9 +368,9 @@ Public Class RepresentativeCreditorsGrid : Inherits ContactFilterBase
             ' For these three types a first name is also required. This method never assigns
             ' firstname from contactData, so the outcome depends on what NewContactRow puts in
             ' that field.
-            If row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Физик) OrElse
+            If row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Person) OrElse
                 row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.КДолжникуАрбитражныйУправляющий) OrElse
-                row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.СРО) Then
+                row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.SelfRegulatoryOrganization) Then
                 If String.IsNullOrEmpty(row.lastname) OrElse String.IsNullOrEmpty(row.firstname) Then eEfrsbSetting = True
             Else
                 If String.IsNullOrEmpty(row.lastname) Then eEfrsbSetting = True

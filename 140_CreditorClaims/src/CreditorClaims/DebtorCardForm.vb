@@ -83,7 +83,7 @@ Public Class DebtorCardForm
         Dim contactDS = ContactBO.GetNotPhysical(Guid.Empty)
         Dim consts = New List(Of Object)()
         For Each cont In contactDS.Contact
-            If cont.type_id = DBCommon.GetGuid(DBCommon.ContactType.LEGAL) Then
+            If cont.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company) Then
                 consts.Add(ContactMapper.CreateContactSearchResult(cont, False))
             End If
         Next

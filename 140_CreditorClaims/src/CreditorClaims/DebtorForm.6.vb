@@ -257,7 +257,7 @@ Partial Public Class DebtorForm
                             If names.Length > 2 Then
                                 row.middlename = names(2)
                             End If
-                            row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Individual)
+                            row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
                             row.description = "Контрагент создан для перечисления прожиточного минимума должника " & DebtorRow.fullname
                             ds.Contact.AddContactRow(row)
                             ' The new contact id is written back into the receiver. On the next

@@ -93,7 +93,7 @@ Namespace CreditorClaims
             For Each spouse In spouses.Where(Function(s) existingSpouses.All(Function(gs) Not gs.AreEqual(s)))
                 Dim contactRow = contacts.Contact.NewContactRow()
                 contactRow.contact_id = Guid.NewGuid()
-                contactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Spouse)
+                contactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
                 contactRow.lastname = If(String.IsNullOrEmpty(spouse.LastName), "", spouse.LastName)
                 contactRow.firstname = If(String.IsNullOrEmpty(spouse.FirstName), "", spouse.FirstName)
                 contactRow.middlename = If(String.IsNullOrEmpty(spouse.MiddleName), "", spouse.MiddleName)

@@ -375,7 +375,7 @@ Module EnvelopeBuilder
 
         Dim Deptor As OBVEVO.Data.DeptorDS.DeptorRow
 
-        If ueInfoText.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Организация) Then
+        If ueInfoText.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company) Then
             Dim fio = ueInfoText.lastname & " " & ueInfoText.firstname & " " & ueInfoText.middlename
 
             res.ToName = ConvertName(fio)

@@ -23,14 +23,14 @@ Public Class FilterRegistry
         ' Each contact type gets its own grid with a display title. These grids are gathered into
         ' ContactTypes below.
         LFilters.ContactsPerson = New ContactTypeGrid("Физические лица", OBVEVO.Data.DBCommon.ContactType.Person)
-        LFilters.ContactsJudg = New ContactTypeGrid("Суды", OBVEVO.Data.DBCommon.ContactType.Judg)
+        LFilters.ContactsJudg = New ContactTypeGrid("Суды", OBVEVO.Data.DBCommon.ContactType.Court)
         LFilters.ContactsCompany = New ContactTypeGrid("Организации", OBVEVO.Data.DBCommon.ContactType.Company)
         LFilters.ContactsPress = New ContactTypeGrid("Печатные органы", OBVEVO.Data.DBCommon.ContactType.Press)
         LFilters.ContactsOther = New ContactTypeGrid("Фискальные органы", OBVEVO.Data.DBCommon.ContactType.Other)
         LFilters.ContactsBank = New ContactTypeGrid("Кредитные организации", OBVEVO.Data.DBCommon.ContactType.Bank)
         LFilters.ContactsTax = New ContactTypeGrid("Налоговые органы", OBVEVO.Data.DBCommon.ContactType.Tax)
         LFilters.ContactsCommissioner = New ContactTypeGrid("Уполномоченные органы", OBVEVO.Data.DBCommon.ContactType.Commissioner)
-        LFilters.ContactsSelfControl = New ContactTypeGrid("СРО", OBVEVO.Data.DBCommon.ContactType.SelfControl)
+        LFilters.ContactsSelfControl = New ContactTypeGrid("СРО", OBVEVO.Data.DBCommon.ContactType.SelfRegulatoryOrganization)
 
         ' The category lists differ only by title and by the code letter passed second.
         LFilters.CategoriesExpences = New CategoryList("Виды расходов", "E")

@@ -50,7 +50,7 @@ Public Class MailOutManager
         Try
             ' Loaded once per call, so the physical checks for each recipient are in-memory
             ' lookups.
-            _physicalContacts = ContactBO.GetByTypeId(DBCommon.GetGuid(DBCommon.ContactType.Physical), Guid.Empty)
+            _physicalContacts = ContactBO.GetByTypeId(DBCommon.GetGuid(DBCommon.ContactType.Person), Guid.Empty)
             Dim procRow As ManagerProcedureDS.ManagerProcedureRow = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
             Dim mask As String = procRow.mask_mail_out
             Dim Deptor As DeptorDS.DeptorRow = DeptorBO.GetById(procRow.deptor_id).Deptor(0)

@@ -266,7 +266,7 @@ Namespace CreditorClaims
                 ' A 10-character INN, the length used for legal entities, overrides the grid's
                 ' type. Any other length, or no INN, keeps the type this grid was built with.
                 If Not ContactRow.IsinnNull AndAlso ContactRow.inn.Length = 10 Then
-                    ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.ЮридическоеЛицо)
+                    ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
                 Else
                     ContactRow.type_id = DBCommon.GetGuid(Field_cal_group_title)
                 End If
@@ -286,8 +286,8 @@ Namespace CreditorClaims
                 ' For these types a first name is required too. For a bank, firstname holds
                 ' bank_bik and middlename holds bank_korrschet, so a bank without bank_bik also
                 ' forces the review form.
-                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Арбитражный_управляющий) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Банк) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.РеестродержательСД) Then
-                    If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Банк) Then
+                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Арбитражный_управляющий) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.РеестродержательСД) Then
+                    If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                         ContactRow.middlename = digest.bank_korrschet
                         ContactRow.firstname = digest.bank_bik
                     End If
@@ -360,7 +360,7 @@ Namespace CreditorClaims
                 Case Is = DBCommon.ContactType.РеестродержательСД
                     MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Регистраторы.ToString
                     MyBase.Analytics.SearchInAnalytics = True
-                Case Is = DBCommon.ContactType.Банк
+                Case Is = DBCommon.ContactType.Bank
                     MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Банки.ToString
                     MyBase.Analytics.SearchInAnalytics = True
                 Case Is = DBCommon.ContactType.Временный_управляющий
@@ -430,8 +430,8 @@ Namespace CreditorClaims
                 ContactRow.lastname = lastname
                 ContactRow.ContactFullName = lastname
                 ' РеестродержательСД is not in this check, so here it needs only a last name.
-                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Арбитражный_управляющий) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Банк) Then
-                    If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Банк) Then
+                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Арбитражный_управляющий) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
+                    If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                         ContactRow.middlename = digest.bank_korrschet
                         ContactRow.firstname = digest.bank_bik
                     End If

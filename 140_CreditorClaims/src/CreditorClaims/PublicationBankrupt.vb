@@ -362,7 +362,7 @@ Namespace CreditorClaims
         End Function
 
         Public Function FindJudgesByName(text As String) As String Implements IManagerProcedurePropsMainTabExternal(Of ManProcGeneralTab).FindJudgesByName
-            Dim result As ContactDS = BO.ContactBO.FindContactByNameAndType(text, DBCommon.GetGuid(DBCommon.ContactType.Judge), 10)
+            Dim result As ContactDS = BO.ContactBO.FindContactByNameAndType(text, DBCommon.GetGuid(DBCommon.ContactType.Court), 10)
 
             Dim itemsList As New List(Of Object)
 

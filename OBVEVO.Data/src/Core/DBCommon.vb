@@ -51,6 +51,28 @@ Public Module DBCommon
         DeceasedDebtor = 11
     End Enum
 
+    ''' <summary>Contact types, rows of ContactType.</summary>
+    Public Enum ContactType
+        Person = 1
+        Court = 2
+        Company = 3
+        Press = 4
+        Other = 5
+        Bank = 6
+        Tax = 7
+        Commissioner = 8
+        SelfRegulatoryOrganization = 9
+    End Enum
+
+    ''' <summary>The queues of current (post-petition) claims, as CreditorRegistry.queue stores them.</summary>
+    Public Enum CreditorRegistryQueueType
+        EleventhQueue = 11
+        EleventhProlongQueue = 12
+        TwelfthQueue = 13
+        ThirteenthQueue = 14
+        ThirdQueueWithoutRights = 15
+    End Enum
+
 #End Region
 
 #Region "Ids"

@@ -154,7 +154,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
         {
             var sb = new StringBuilder();
 
-            if (contactRow.type_id != DBCommon.GetGuid(DBCommon.ContactType.ФизическоеЛицо))
+            if (contactRow.type_id != DBCommon.GetGuid(DBCommon.ContactType.Person))
             {
                 var ogrn = "________";
                 if (!contactRow.IsogrnNull() && !string.IsNullOrEmpty(contactRow.ogrn))
@@ -240,7 +240,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
             var occurrenceReason = GetCreditorClaimBase(firstClaim, "________");
 
             var creditor = firstClaim.ContactRow;
-            var isFLType = creditor.type_id == DBCommon.GetGuid(DBCommon.ContactType.ФизическоеЛицо);
+            var isFLType = creditor.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person);
             var creditorName = isFLType ? StringUtils.GetTextToPadezh(creditor.ContactFullName, Padezh.Родительный) : creditor.lastname;
 
             decimal sum=0;
@@ -347,7 +347,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
             var creditorContact = firstClaim.ContactRow;
             // Individuals are named by full name in the genitive case; others by short name,
             // falling back to lastname.
-            var isFiz = (creditorContact?.type_id ?? Guid.Empty) == DBCommon.GetGuid(DBCommon.ContactType.ФизическоеЛицо);
+            var isFiz = (creditorContact?.type_id ?? Guid.Empty) == DBCommon.GetGuid(DBCommon.ContactType.Person);
             var creditorInfo = isFiz ? StringUtils.GetTextToPadezh(creditorContact.ContactFullName, Padezh.Родительный) : GetDisplayName(creditorContact);
             var innOgrnCreditorInfo = GetInnOgrnText(creditorContact.IsinnNull()?string.Empty: creditorContact.inn, creditorContact.IsogrnNull() ? string.Empty : creditorContact.ogrn, isFiz);
 

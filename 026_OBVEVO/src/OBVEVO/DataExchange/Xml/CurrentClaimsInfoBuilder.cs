@@ -255,7 +255,7 @@ namespace OBVEVO.DataExchange.Xml
             // a person, and any other type as an organization.
             if (contactRow.IsinnNull() || string.IsNullOrEmpty(contactRow.inn))
             { // нет ИНН
-                if (contactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Organization))
+                if (contactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Company))
                     return false;
                 else
                     return true;
@@ -268,9 +268,9 @@ namespace OBVEVO.DataExchange.Xml
                 { // ИНН физ лица
                     return false;
                 }
-                else if (contactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Organization) && contactRow.inn.Length == 10)
+                else if (contactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Company) && contactRow.inn.Length == 10)
                     return true;
-                else if (contactRow.type_id != DBCommon.GetGuid(DBCommon.ContactType.Organization))
+                else if (contactRow.type_id != DBCommon.GetGuid(DBCommon.ContactType.Company))
                     return true;
                 else
                 {

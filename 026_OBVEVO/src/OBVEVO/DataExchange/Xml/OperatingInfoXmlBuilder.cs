@@ -243,7 +243,7 @@ namespace OBVEVO.DataExchange.Xml
             // With no INN, only a contact typed as a physical person counts as an individual.
             if (row.IsinnNull() || string.IsNullOrEmpty(row.inn)) // для контактов Компаний и для контактов с инн без уточнения типа
             {
-                if (row.type_id == DBCommon.GetGuid(DBCommon.ContactType.PHYSICAL_PERSON))
+                if (row.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person))
                 {
                     return false;
                 }
@@ -259,12 +259,12 @@ namespace OBVEVO.DataExchange.Xml
 
             // Every remaining case returns true, so any INN other than 12 digits means an
             // organisation.
-            if (row.type_id == DBCommon.GetGuid(DBCommon.ContactType.PHYSICAL_PERSON) && row.inn.Length == 10)
+            if (row.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person) && row.inn.Length == 10)
             {
                 return true;
             }
 
-            if (row.type_id != DBCommon.GetGuid(DBCommon.ContactType.PHYSICAL_PERSON)) // любые контакты, которые не Физические лица
+            if (row.type_id != DBCommon.GetGuid(DBCommon.ContactType.Person)) // любые контакты, которые не Физические лица
             {
                 return true;
             }

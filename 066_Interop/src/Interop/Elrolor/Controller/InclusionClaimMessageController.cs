@@ -365,7 +365,7 @@ namespace Interop.Elrolor.Controller
             var sb = new StringBuilder();
 
             string nameKreditor;
-            if (firstClaim.ContactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Physical))
+            if (firstClaim.ContactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person))
             {
                 nameKreditor = StringUtils.FullName(firstClaim.ContactRow.IsfirstnameNull() ? string.Empty : firstClaim.ContactRow.firstname
                                                         , firstClaim.ContactRow.IsmiddlenameNull() ? string.Empty : firstClaim.ContactRow.middlename

@@ -1968,7 +1968,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             row.is_active = !ds.DeptorAccount.Cast<DeptorAccountDS.DeptorAccountRow>().Any(row1 => !row1.Isis_activeNull() && row1.is_active);
             row.account_form = accounts.type;
             row.account_type = 0;
-            var tempDs = ContactBO.GetContactByNameByType(accounts.name, DBCommon.ContactType.КредитнаяОрганизация);
+            var tempDs = ContactBO.GetContactByNameByType(accounts.name, DBCommon.ContactType.Bank);
             // tempDs being null means no credit-organisation contact has that name. Only then is a
             // bank contact created, with the BIK in firstname and the account number in
             // middlename.
@@ -1977,7 +1977,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 var cRow = ContactBO.NewContactRow(contactDS);
                 cRow.ContactFullName = accounts.name;
                 cRow.lastname = accounts.name;
-                cRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.КредитнаяОрганизация);
+                cRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank);
                 var regex = new Regex(@"^\d{9}$");
                 // A BIK is accepted only as exactly 9 digits and an account number only as exactly
                 // 20. For example, "04452522" (8 digits) marks the entry incomplete.
@@ -2112,11 +2112,11 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 if (contact.type == "organization")
                 {
                     cRow.lastname = contact.name;
-                    cRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.ЮрЛицо);
+                    cRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company);
                 }
                 else
                 {
-                    cRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.ФизЛицо);
+                    cRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person);
                     // A person's name needs at least two words, as last name then first name. A
                     // third word becomes the middle name; four or more words keep only the first
                     // two and leave the middle name empty.

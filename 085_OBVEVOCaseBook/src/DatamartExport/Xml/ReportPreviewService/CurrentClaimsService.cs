@@ -64,7 +64,7 @@ namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
                 var creditorRow = ContactBO.GetById(creditor._contact_id).Contact[0];
                 // An address is appended only for contacts that are not individuals, and only when
                 // the address is not empty.
-                if ((Guid)creditorRow.type_id != DBCommon.GetGuid(DBCommon.ContactType.Physical))
+                if ((Guid)creditorRow.type_id != DBCommon.GetGuid(DBCommon.ContactType.Person))
                 {
                     var address = ContactBO.GetContactAddress(creditor._contact_id);
                     if (!string.IsNullOrEmpty(address))

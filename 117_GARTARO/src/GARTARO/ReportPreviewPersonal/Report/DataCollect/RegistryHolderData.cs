@@ -103,7 +103,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 // Only physical persons have their full name declined, using sex to choose the
                 // grammatical gender. Other contacts keep the undeclined short name, or the full
                 // name when the short one is empty.
-                if (conRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Physical))
+                if (conRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person))
                 {
                     registryHolderFullNameImenit =
                     GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName
@@ -243,7 +243,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     conRow.lastname);
                 // Only physical persons get a declined name; others use the short name, or the
                 // full name when that is empty.
-                if (conRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Physical))
+                if (conRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person))
                 {
                     registryHolderFullNameImenit =
                     MorpherDeclension.ExclusionWordsName

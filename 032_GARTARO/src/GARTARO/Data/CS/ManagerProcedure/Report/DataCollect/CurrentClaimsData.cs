@@ -408,7 +408,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 ContactDS contactDs = ContactBO.GetById(claimRow._contact_id);
                 // An address is added only for creditors that are not individuals. Contact[0]
                 // assumes the contact exists.
-                if (contactDs.Contact[0].type_id != DBCommon.GetGuid(DBCommon.ContactType.ФизЛицо))
+                if (contactDs.Contact[0].type_id != DBCommon.GetGuid(DBCommon.ContactType.Person))
                 {
                     string address = ContactBO.GetContactAddress(claimRow._contact_id);
                     if (!string.IsNullOrEmpty(address))
