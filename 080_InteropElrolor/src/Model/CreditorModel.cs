@@ -23,7 +23,7 @@ namespace Interop.Elrolor.Model
 		{
 			if( contactRow == null ) return;
 
-			IsPhysical = contactRow.type_id == OBVEVO.Data.DBCommon.GetGuid( OBVEVO.Data.DBCommon.ContactType.physical );
+			IsPhysical = contactRow.type_id == OBVEVO.Data.DBCommon.GetGuid( OBVEVO.Data.DBCommon.ContactType.Person );
 
 			if( IsPhysical )
 			{
