@@ -153,7 +153,7 @@ Namespace ManagerProcedureForms
 
         Overrides ReadOnly Property AMAFilterType As BO.AMAFilterTypes
             Get
-                Return BO.AMAFilterTypes.Contact
+                Return BO.AMAFilterTypes.Contacts
             End Get
         End Property
     End Class

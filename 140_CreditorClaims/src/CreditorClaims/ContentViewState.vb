@@ -56,7 +56,7 @@ Namespace CreditorClaims
 
         Public Overrides ReadOnly Property AMAFilterType() As OBVEVO.Data.BO.AMAFilterTypes
             Get
-                Return OBVEVO.Data.BO.AMAFilterTypes.AMD_Acounting
+                Return OBVEVO.Data.BO.AMAFilterTypes.AccountTransactions
             End Get
         End Property
 

@@ -376,7 +376,7 @@ Namespace CreditorClaims
 
         Public Overrides ReadOnly Property AMAFilterType() As OBVEVO.Data.BO.AMAFilterTypes
             Get
-                Return AMAFilterTypes.transactions
+                Return AMAFilterTypes.AccountTransactions
             End Get
         End Property
 

@@ -224,7 +224,7 @@ Namespace CreditorClaims
 
         Public Overrides ReadOnly Property AMAFilterType As AMAFilterTypes
             Get
-                Return AMAFilterTypes.Rre
+                Return AMAFilterTypes.RegistryClaim
             End Get
         End Property
 

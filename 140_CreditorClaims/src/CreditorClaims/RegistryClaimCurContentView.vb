@@ -439,7 +439,7 @@ Public Class RegistryClaimCurViewState
 
     Public Overrides ReadOnly Property AMAFilterType() As BO.AMAFilterTypes
         Get
-            Return BO.AMAFilterTypes.RegistryCur
+            Return BO.AMAFilterTypes.RegistryClaimCurFilter
         End Get
     End Property
 
