@@ -256,8 +256,8 @@ Public Class AdminForm
         _adminViewModel.DbInfo.BackUpPath = "Не производилось"
 
         Dim Date_backup As Date
-        ' The backup date is read only when the status is none of Empty, EmptyOldVersion,
-        ' OpeningError or Locked, and it is parsed with ru-RU rules; otherwise the text set above
+        ' The backup date is read only when the status is none of NotExist, WrongCredentials,
+        ' ConnectionError or NoAccess, and it is parsed with ru-RU rules; otherwise the text set above
         ' stays.
         If AmaState.GetStatusAma(True) <> StatusDB.NotExist AndAlso AmaState.GetStatusAma(True) <> StatusDB.WrongCredentials AndAlso AmaState.GetStatusAma(True) <> StatusDB.ConnectionError AndAlso AmaState.GetStatusAma(True) <> StatusDB.NoAccess AndAlso Date.TryParse(OBVEVO.Data.BO.SystemBO.GetSystemTableValue("DATEBACKUP", Nothing), Globalization.CultureInfo.CreateSpecificCulture("ru-RU"), Globalization.DateTimeStyles.None, Date_backup) Then
             _adminViewModel.DbInfo.BackUpPath = Util.GetDateTime(Date_backup)

@@ -74,8 +74,8 @@ Public Class LicenceManagerForm
     Private Sub Form_Load()
         Cursor = Cursors.WaitCursor
         Try
-            ' The form closes unless the database check passes or the database status is UpdateDB
-            ' or NewDB.
+            ' The form closes unless the database check passes or the database status is UpdateNeeded
+            ' or NewDatabase.
             If Not DB.CheckDatabase AndAlso AppSession.GetStatusDB(True) <> DB.StatusDB.UpdateNeeded AndAlso AppSession.GetStatusDB(True) <> DB.StatusDB.NewDatabase Then
                 Close()
                 Exit Sub
@@ -100,7 +100,7 @@ Public Class LicenceManagerForm
 
 
     Private Sub SetButtonsEnabled()
-        ' New is enabled only while the status is UpdateDB, and in support mode only while the
+        ' New is enabled only while the status is UpdateNeeded, and in support mode only while the
         ' list is empty.
         If AppSession.GetStatusDB(True) <> DB.StatusDB.UpdateNeeded OrElse (IsSupport AndAlso lbLicence.Items.Count > 0) Then
             btnNew.Enabled = False

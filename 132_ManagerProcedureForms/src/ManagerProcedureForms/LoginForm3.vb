@@ -125,7 +125,7 @@ Namespace ManagerProcedureForms
 
 				Call OBVEVO.Data.DB.GetStatusDB()
 				' Goes to the admin form only when the database check fails and the state is not
-				' TunedDB.
+				' UpdateNeeded.
 				If Not OBVEVO.Data.DB.CheckDatabase() AndAlso AmaState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.UpdateNeeded Then
 					Return StartupAction.RunFormAdmin
 				End If
@@ -156,7 +156,7 @@ Namespace ManagerProcedureForms
 						End If
 				End Select
 
-				' Any state other than OpenDB, including TunedDB after registration, sends the
+				' Any state other than Ok, including UpdateNeeded after registration, sends the
 				' user to the admin form.
 				If AmaState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.Ok Then
 					Return StartupAction.RunFormAdmin

@@ -241,7 +241,7 @@ Public Class DbSettingsForm
         dbStatus = DB.GetStatusDB()
 
         fullLicence = True
-        ' Only DataExists and UpdateNeeded allow saving. Every other status is shown, and the
+        ' Only Ok and UpdateNeeded allow saving. Every other status is shown, and the
         ' original settings are restored.
         If dbStatus = DB.StatusDB.Ok OrElse dbStatus = DB.StatusDB.UpdateNeeded Then
             fullLicence = _CanJoinNonFullLicence()
@@ -311,7 +311,7 @@ Public Class DbSettingsForm
         End Select
 
         ' A licence mismatch overrides the status text and colour set above, including for
-        ' DataExists.
+        ' Ok.
         If Not fullLicence Then
             lblDbStatusValue.ForeColor = Color.Red
             lblDbStatusValue.Text = "База данных не подходит для текущей лицензии"

@@ -74,7 +74,7 @@ Public Class LicenceManagerForm
         Me.Cursor = Cursors.WaitCursor
         Try
             ' When the database check fails, the dialog stays open only for status Full or
-            ' FullAccessCheckKeyFail. The Finally still restores the cursor after the early
+            ' NewDatabase. The Finally still restores the cursor after the early
             ' Return.
             If Not DB.CheckDatabase Then
                 If Not WorkspaceState.GetStatusDB(True) = DB.StatusDB.NewDatabase AndAlso Not WorkspaceState.GetStatusDB(True) = DB.StatusDB.UpdateNeeded Then

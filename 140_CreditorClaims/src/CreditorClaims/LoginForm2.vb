@@ -565,7 +565,7 @@ Namespace CreditorClaims
         End Function
 
         ''' <summary>
-        ''' NotUpdated and ManagerFalse also count as connected. Only the other statuses block
+        ''' UpdateNeeded and NewDatabase also count as connected. Only the other statuses block
         ''' sign-in.
         ''' </summary>
         Private Function BDLoginned() As Boolean

@@ -951,7 +951,7 @@ Namespace CreditorClaims
             Dim connectedVersion As AMAVersion = Nothing
 
             Dim dbAppVersion As AMAVersion = WorkspaceState.DBVersionApp
-            ' The connected database version is read only when the status is UpBase. Otherwise
+            ' The connected database version is read only when the status is Ok. Otherwise
             ' connectedVersion stays Nothing unless the release scan below sets it.
             If GetStatusDB(True) = StatusDB.Ok Then
                 connectedVersion = ConnectedDBVersion

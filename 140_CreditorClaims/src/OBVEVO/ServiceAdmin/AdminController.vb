@@ -51,7 +51,7 @@ Namespace OBVEVO.ServiceAdmin
 
         Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
             Dim status As StatusDB = WorkspaceState.GetStatusDB(False)
-            ' While data is being moved, WaitConnect does not count as ready. This disables
+            ' While data is being moved, Ok does not count as ready. This disables
             ' compaction and restore, and the key manager too unless an update is pending.
             Dim isWaitConnect As Boolean = status = StatusDB.Ok AndAlso (Not AdminState.IsMoveData)
             Dim isUpdate As Boolean = status = StatusDB.UpdateNeeded
@@ -163,7 +163,7 @@ Namespace OBVEVO.ServiceAdmin
                 eEfrsbSetting.TextBoxPathZip.Text & vbNewLine & vbNewLine & _
                 "Рекомендуем сохранить ее в надежном месте.")
                 ' Backup path and date are written to the database only when the status is
-                ' WaitConnect. In any other state the backup file exists but is not recorded.
+                ' Ok. In any other state the backup file exists but is not recorded.
                 If WorkspaceState.GetStatusDB(True) = StatusDB.Ok Then
                     SystemBO.SetSystemTableValue("PATHBACKUP", eEfrsbSetting.TextBoxPathZip.Text)
                     ' Stored as text formatted with the ru-RU culture, independent of the
