@@ -75,7 +75,7 @@ namespace GARTARO.DBHelpers
         /// </summary>
         private static IDBConnectionFactory GetDefaultDbConnectionFactory()
         {
-            return new GartaroSettingsDbConnection()
+            return new AmaSettingsDbConnection()
             {
                 UseConnectionPool = UseConnectionPool
             };
@@ -183,7 +183,7 @@ namespace GARTARO.DBHelpers
             builder.Host = connectionSettings.Hostname;
             builder.Port = connectionSettings.Port;
             builder.Database = connectionSettings.DbName;
-            builder.UserName = connectionSettings.Username;
+            builder.Username = connectionSettings.Username;
             builder.Password = connectionSettings.Password;
             builder.ApplicationName = connectionSettings.ApplicationName;
            
