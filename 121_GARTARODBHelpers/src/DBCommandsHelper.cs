@@ -16,7 +16,7 @@ namespace GARTARO.DBHelpers
         /// <summary> Проверяет, имеет ли подключение к БД тип соединения OleDbConnection. </summary>
         /// <param name="conn"> Объект подключения. </param>
         /// <returns> Логическое значение, указывающее, является ли подключения к БД типа OleDbConnection или нет. </returns>
-        public static bool IsMSAccess(IDbConnection conn) => conn.GetType() == typeof(OleDbConnection);
+        public static bool IsMSAccess(this IDbConnection conn) => conn.GetType() == typeof(OleDbConnection);
 
         /// <summary> Проверяет, имеет ли подключение к БД тип соединения NpgsqlConnection. </summary>
         /// <param name="conn"> Объект подключения. </param>
@@ -47,7 +47,7 @@ namespace GARTARO.DBHelpers
         /// <param name="type"> Тип параметра. </param>
         /// <param name="size"> Размер параметра. </param>
         /// <param name="sourceColumn"> Столбец источника. </param>
-        public static void AddParameterWithoutValue(IDbCommand cmd, string parameterName, DbType type, int size, string sourceColumn)
+        public static void AddParameterWithoutValue(this IDbCommand cmd, string parameterName, DbType type, int size, string sourceColumn)
         {
             var param = cmd.CreateParameter();
             param.ParameterName = parameterName;
@@ -65,7 +65,7 @@ namespace GARTARO.DBHelpers
         /// <param name="parameterName"> Имя параметра. </param>
         /// <param name="type"> Тип параметра. </param>
         /// <param name="value"> Указанное значение. </param>
-        public static void AddParameterWithValue(IDbCommand cmd, string parameterName, DbType type, object value)
+        public static void AddParameterWithValue(this IDbCommand cmd, string parameterName, DbType type, object value)
         {
             var param = cmd.CreateParameter();
             param.ParameterName = parameterName;
