@@ -4,7 +4,6 @@ using System.Diagnostics;
 using System.IO;
 using System.Windows.Forms;
 
-using gartaro.esbld.valvinia;
 
 
 namespace gartaro.datamart

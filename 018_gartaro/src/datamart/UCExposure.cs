@@ -1,5 +1,4 @@
 using gartaro.valvinia;
-using gartaro.esbld.valvinia;
 using System;
 using System.Windows.Forms;
 

@@ -257,6 +257,8 @@ namespace gartaro.valvinia
         /// </summary>
         public class Exception : System.Exception
         {
+            public Exception(string message) : base(message) { }
+
             public Exception(string message, string url, HttpStatusCode status, string response_body) : base(message)
             {
                 this.status = status;

@@ -73,7 +73,7 @@ namespace valvinia.rams
 			PrepareHeadersRAMS();
 
 			HttpStatusCode STATUS = default(HttpStatusCode);
-			String res = HttpGet(url, ref STATUS);
+			String res = HttpGet(url, out STATUS);
 
 			// CheckStatusOK receives the URL, status and body, so any handling of a status other
 			// than OK happens inside it.

@@ -7,8 +7,6 @@ using System.Runtime.Serialization.Formatters.Binary;
 
 using System.Security.Cryptography;
 
-using xc.Space;
-using xc.Сервисы;
 
 namespace gartaro.valvinia.amap
 {

@@ -6,7 +6,6 @@ using System.Runtime.Serialization.Formatters.Binary;
 
 using System.Security.Cryptography;
 
-using xc.Space;
 
 using gartaro.valvinia.amap;
 

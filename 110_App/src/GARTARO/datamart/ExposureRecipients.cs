@@ -18,7 +18,7 @@ namespace gartaro.datamart
         /// instance. Passing the same object as source and target would clear the list before it is
         /// copied.
         /// </summary>
-        public static void CopyFrom(ExposureRecipients source, ExposureRecipients target)
+        public static void CopyFromTo(ExposureRecipients source, ExposureRecipients target)
         {
             target.Transmit = source.Transmit;
             target.ToAll = source.ToAll;

@@ -1,7 +1,6 @@
 using System;
 using System.Web.Script.Serialization;
 using System.Text;
-using App.Bridge;
 
 namespace gartaro.datamart
 {
@@ -51,10 +50,10 @@ namespace gartaro.datamart
         /// The MD5 of the UTF-8 canonical JSON, compared against the stored digest to decide
         /// whether the item needs uploading again.
         /// </summary>
-        public string ComputeDigest()
+        public string md5()
         {
             string json = ToJson();
-            return Md5Hasher.ComputeHex(Encoding.UTF8.GetBytes(json));
+            return Hash.md5(Encoding.UTF8.GetBytes(json));
         }
 
         public static void CopyFields(ОбъектКМ_для_экспозиции source, ОбъектКМ_для_экспозиции target)

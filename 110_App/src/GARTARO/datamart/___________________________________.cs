@@ -21,13 +21,13 @@ namespace gartaro.datamart
         {
             target.Категория = source.Категория;
             target.Стадия = source.Стадия;
-            ExposureRecipients.CopyFrom(source.Круг_лиц_с_доступом, target.Круг_лиц_с_доступом);
+            ExposureRecipients.CopyFromTo(source.Круг_лиц_с_доступом, target.Круг_лиц_с_доступом);
             target.КлассификацияЕФРСБ.Clear();
             foreach (Efrsb_property_class propertyClass in source.КлассификацияЕФРСБ)
             {
                 // Each class is copied through A() so that ToJson can null the names on the copy
                 // without touching the original item.
-                target.КлассификацияЕФРСБ.Add(propertyClass.A());
+                target.КлассификацияЕФРСБ.Add(propertyClass.Clone());
             }
         }
     }
