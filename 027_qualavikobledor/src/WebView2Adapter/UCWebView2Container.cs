@@ -11,7 +11,7 @@ using System.Threading;
 using System.Threading.Tasks;
 using System.Windows.Forms;
 
-namespace qualavik.obledor.WebView2Adapter
+namespace GARTARO.WebView2Adapter
 {
     /// <summary>
     /// Контейнер компонента WebView2 браузера
