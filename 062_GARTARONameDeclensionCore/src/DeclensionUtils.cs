@@ -30,23 +30,23 @@ namespace GARTARO.NameDeclension.Core
         /// <param name="info">Элемент для запроса</param>
         /// <param name="padezh"> Падеж для склонения</param>
         /// <returns>Полное ФИО</returns>
-        public static string GetFullName(this DeclensionFIOInfo info, Padezh padezh = Padezh.Imenit)
+        public static string GetFullName(this DeclensionFIOInfo info, Padezh padezh = Padezh.Nominative)
         {
             // Picks the stored form for the requested case. An unknown enum value yields an empty
             // string rather than throwing.
             switch (padezh)
             {
-                case Padezh.Imenit:
+                case Padezh.Nominative:
                     return GetFullName(info.Nominative);
-                case Padezh.Roditelny:
+                case Padezh.Genitive:
                     return GetFullName(info.Genitive);
-                case Padezh.Datelny:
+                case Padezh.Dative:
                     return GetFullName(info.Dative);
-                case Padezh.Vinitelny:
+                case Padezh.Accusative:
                     return GetFullName(info.Accusative);
-                case Padezh.Tvoritelny:
+                case Padezh.Ablative:
                     return GetFullName(info.Ablative);
-                case Padezh.Predlozhny:
+                case Padezh.PrepositionalNoPreposition:
                     return GetFullName(info.Prepositional);
                 default:
                     return string.Empty;
@@ -80,21 +80,21 @@ namespace GARTARO.NameDeclension.Core
         /// <param name="info">Элемент для запроса</param>
         /// <param name="padezh"> Падеж для склонения</param>
         /// <returns>Сокращённое ФИО</returns>
-        public static string GetShortName(this DeclensionFIOInfo info, Padezh padezh = Padezh.Imenit)
+        public static string GetShortName(this DeclensionFIOInfo info, Padezh padezh = Padezh.Nominative)
         {
             switch (padezh)
             {
-                case Padezh.Imenit:
+                case Padezh.Nominative:
                     return GetShortName(info.Nominative);
-                case Padezh.Roditelny:
+                case Padezh.Genitive:
                     return GetShortName(info.Genitive);
-                case Padezh.Datelny:
+                case Padezh.Dative:
                     return GetShortName(info.Dative);
-                case Padezh.Vinitelny:
+                case Padezh.Accusative:
                     return GetShortName(info.Accusative);
-                case Padezh.Tvoritelny:
+                case Padezh.Ablative:
                     return GetShortName(info.Ablative);
-                case Padezh.Predlozhny:
+                case Padezh.PrepositionalNoPreposition:
                     return GetShortName(info.Prepositional);
                 default:
                     return string.Empty;
@@ -143,17 +143,17 @@ namespace GARTARO.NameDeclension.Core
             if (string.IsNullOrEmpty(declension.Nominative)) return text;
             switch (p)
             {
-                case Padezh.Imenit:
+                case Padezh.Nominative:
                     return declension.Nominative;
-                case Padezh.Roditelny:
+                case Padezh.Genitive:
                     return declension.Genitive;
-                case Padezh.Datelny:
+                case Padezh.Dative:
                     return declension.Dative;
-                case Padezh.Vinitelny:
+                case Padezh.Accusative:
                     return declension.Accusative;
-                case Padezh.Tvoritelny:
+                case Padezh.Ablative:
                     return declension.Ablative;
-                case Padezh.Predlozhny:
+                case Padezh.PrepositionalNoPreposition:
                     return declension.Prepositional;
                 default:
                     return text;
@@ -461,18 +461,18 @@ namespace GARTARO.NameDeclension.Core
         {
             switch (p)
             {
-                case Padezh.Roditelny:
+                case Padezh.Genitive:
                     return declension.Genitive;
-                case Padezh.Datelny:
+                case Padezh.Dative:
                     return declension.Dative;
-                case Padezh.Vinitelny:
+                case Padezh.Accusative:
                     return declension.Accusative;
-                case Padezh.Tvoritelny:
+                case Padezh.Ablative:
                     return declension.Ablative;
-                case Padezh.Predlozhny:
+                case Padezh.PrepositionalNoPreposition:
                     return declension.Prepositional;
                 default:
-                    // Imenit and any unknown value both give the nominative, unlike the text
+                    // Nominative and any unknown value both give the nominative, unlike the text
                     // overload, which returns the input text for an unknown value.
                     return declension.Nominative;
             }
