@@ -1,6 +1,7 @@
 using AuthErrorModels;
 using Core.Errors;
 using log4net;
+using OBVEVO.Analytics.GoogleCalendarAPI.Auth;
 using OBVEVO.Analytics.GoogleCalendarAPI.Models;
 using OBVEVO.Common;
 using System;
@@ -37,7 +38,7 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI
         /// </summary>
         private readonly string _link = Settings.Instance.GoogleCalendarLink + "/calendars";
 
-        private readonly TokenStorage _auth;
+        private readonly AuthServiceManual _auth;
 
         public GoogleCalendarClient(Guid userID)
         {
@@ -45,19 +46,19 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI
             // Each user gets a separate token file, accessToken_{userID}.txt inside the configured
             // folder, so clients for different users never share a token.
             var accessTokenFilename = Path.Combine(Settings.Instance.GoogleCalendarAccessTokensFolder, string.Format("accessToken_{0}.txt", userID));
-            this._auth = new TokenStorage(accessTokenFilename);
+            this._auth = new AuthServiceManual(accessTokenFilename);
         }
 
         #region Авторизация
 
         public bool IsAuthorized()
         {
-            return _auth.IsAuthorized();
+            return _auth.AccessTokenExists();
         }
 
         public void Logout()
         {
-            _auth.Logout();
+            _auth.RevokeAccessToken();
         }
 
         /// <summary>
@@ -68,7 +69,7 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI
         {
             try
             {
-                _auth.AuthorizeUser();
+                _auth.Auth();
                 return true;
             }
             catch (OperationCanceledException)
@@ -416,15 +417,15 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI
             // 3. Example: a rateLimitExceeded on every try sends requests at iteration 0, 1, 2 and
             // 3 with three 10 s sleeps, then throws GQuotaLimitExceededException. A refresh at 0
             // uses up one of those steps.
-            if (!_auth.IsAuthorized())
+            if (!_auth.AccessTokenExists())
             {
                 throw new Exception("Не авторизован");
             }
 
             // Refreshing ahead of time means the first request normally carries a valid token.
-            if (_auth.TokenExpired())
+            if (_auth.AccessTokenIsExpired())
             {
-                _auth.GetNewAccessToken();
+                _auth.RefreshAccessToken();
             }
 
             // A new request is built on every attempt, because an HttpWebRequest can be sent only
@@ -447,7 +448,7 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI
                 {
                     try
                     {
-                        _auth.GetNewAccessToken();
+                        _auth.RefreshAccessToken();
 
                         iteration++;
                         return GetGoogleApiResponse(apiMethod, method, iteration);
@@ -508,14 +509,14 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI
         {
             // Same flow as the overload above. The body is serialized and written again on every
             // attempt, since each retry builds a new request.
-            if (!_auth.IsAuthorized())
+            if (!_auth.AccessTokenExists())
             {
                 throw new Exception("Не авторизован");
             }
 
-            if (_auth.TokenExpired())
+            if (_auth.AccessTokenIsExpired())
             {
-                _auth.GetNewAccessToken();
+                _auth.RefreshAccessToken();
             }
 
             var request = CreateRequest(apiMethod);
@@ -536,7 +537,7 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI
                 {
                     try
                     {
-                        _auth.GetNewAccessToken();
+                        _auth.RefreshAccessToken();
 
                         iteration++;
                         return GetGoogleApiResponse(apiMethod, sendObj, contentType, method, iteration);

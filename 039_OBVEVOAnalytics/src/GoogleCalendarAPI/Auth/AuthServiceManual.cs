@@ -1,3 +1,5 @@
+using AuthErrorModels;
+using Core.Errors;
 using OBVEVO.Common;
 using System;
 using System.IO;
@@ -187,7 +189,7 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI.Auth
         #endregion //работа с локальным хранилищем токена
         #region запуск процесса прохождения авторизации
 
-        AccessCode RunBrowserServer()
+        AuthorizationCode RunBrowserServer()
         {
             // запуск браузера со ссылкой авторизации
             int authPort = GetAvailableTcpPortNumber();
@@ -197,7 +199,7 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI.Auth
                 serverAddress)))
             {
                 if (authForm.ShowDialog() == DialogResult.OK)
-                    return new AccessCode() { Code = authForm.UserCode, RedirectURI = serverAddress };
+                    return new AuthorizationCode() { Code = authForm.UserCode, RedirectURI = serverAddress };
                 else
                     throw new OperationCanceledException("Отмена привязки к Google календарю.");
             }
