@@ -109,8 +109,8 @@ Public Class DatabaseTests
         Assert.True(DB.OpenDatabaseConnectionBySettingsConfig(False))
 
         Assert.Equal(DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.GetProcedureType(custom))
-        Assert.True(DBCommon.IsPhysical(custom))
-        Assert.False(DBCommon.IsPhysical(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)))
+        Assert.True(DBCommon.ProcedureForPhysical(custom))
+        Assert.False(DBCommon.ProcedureForPhysical(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

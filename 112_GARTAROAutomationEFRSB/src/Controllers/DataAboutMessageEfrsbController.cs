@@ -708,7 +708,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
             DeptorDS.DeptorRow deptorRow = DeptorBO.GetById(manProcRow.deptor_id).Deptor.FirstOrDefault();
             if (deptorRow != null)
             {
-                if (DBCommon.IsPhysical(manProcRow.procedure_id))
+                if (DBCommon.ProcedureForPhysical(manProcRow.procedure_id))
                 {
                     // A null last name becomes empty, so the StartsWith call below does not throw.
                     string lastName = deptorRow.Islast_nameNull() ? string.Empty : deptorRow.last_name?.Trim();

@@ -26,7 +26,7 @@ Namespace Hashing
          For Each row As ManagerProcedureDS.ManagerProcedureRow In ManagerProcedureList.ManagerProcedure
             ' Physical-person procedures use the personal report model and schema; all others use
             ' the standard one.
-            If DBCommon.IsPhysical(row.procedure_id) Then
+            If DBCommon.ProcedureForPhysical(row.procedure_id) Then
                ExportPersonalReport(row, False)
             Else
                ExportReport(row, False)

@@ -302,7 +302,7 @@ Partial Public Class MainController
     Public Async Sub ExportProcedureToXmlViaDialog(Optional isShortened As Boolean = False)
         DoSendStatisticToDatamart(DMStatisticSections.Export_XML)
         Progress.Start(AMAState.MainForm, "Экспорт по процедуре в XML", "Выделяем место на дисковом пространстве", False, False)
-        Dim isPhysical = DBCommon.IsPhysical(AMAState.ProcedureID)
+        Dim isPhysical = DBCommon.ProcedureForPhysical(AMAState.ProcedureID)
         Progress.ShowMessage("Загружаем информацию")
 
         ' Assigning a new timer attaches OnActionRequested through the Handles clause. The

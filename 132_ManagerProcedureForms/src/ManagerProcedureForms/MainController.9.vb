@@ -30,7 +30,7 @@ Partial Public Class MainController
         xTimer = New System.Windows.Forms.Timer()
         xTimer.Interval = 1000
         xTimer.Start()
-        Dim isPhysical As Boolean = DBCommon.IsPhysical(AMAState.ProcedureID)
+        Dim isPhysical As Boolean = DBCommon.ProcedureForPhysical(AMAState.ProcedureID)
         Dim fileName As String = ""
         Dim physicalReport As GARTARO.ReportPreviewPersonal.Report.Информация_для_отчета_АУ = Nothing
         Dim managerReport As GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ = Nothing

@@ -166,7 +166,7 @@ Partial Public Class MainController
         ' remembered subsection, including committee, worker or electronic meetings, falls back to
         ' the creditor section. The Guid.Empty test stops IsPhysical from being called when no
         ' procedure is selected.
-        If AMAState.currentAssemblySection = "AssemblyDevelopers" AndAlso AMAState.ProcedureID <> Guid.Empty AndAlso Not DBCommon.IsPhysical(AMAState.ProcedureID) _
+        If AMAState.currentAssemblySection = "AssemblyDevelopers" AndAlso AMAState.ProcedureID <> Guid.Empty AndAlso Not DBCommon.ProcedureForPhysical(AMAState.ProcedureID) _
             AndAlso Not AMAState.ProcedureType.Equals(DBCommon.ManagerProcedureType.BankruptcyPhysical) _
             AndAlso Not AMAState.ProcedureType.Equals(DBCommon.ManagerProcedureType.Recover) Then
             AMAState.CurrentSection = "AssemblyDevelopers"
@@ -435,7 +435,7 @@ Partial Public Class MainController
         ' The massa root ignores currentMassaSection. It always opens PersonalItemList for a
         ' physical-person procedure and MassaAllSectionByList otherwise, including when no
         ' procedure is selected.
-        If AMAState.ProcedureID <> Guid.Empty AndAlso DBCommon.IsPhysical(AMAState.ProcedureID) Then
+        If AMAState.ProcedureID <> Guid.Empty AndAlso DBCommon.ProcedureForPhysical(AMAState.ProcedureID) Then
             AMAState.CurrentSection = "PersonalItemList"
         Else
             AMAState.CurrentSection = "MassaAllSectionByList"

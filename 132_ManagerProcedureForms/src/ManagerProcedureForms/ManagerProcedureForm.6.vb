@@ -87,17 +87,17 @@ Partial Public Class ManagerProcedureForm
                 ' combination keeps 11.
                 Dim queue As Integer = 11
                 If person.queue = 1 Then
-                    If (Data.DBCommon.IsPhysical(_procedureTypeId)) Then
+                    If (Data.DBCommon.ProcedureForPhysical(_procedureTypeId)) Then
                         queue = 14
                     End If
                 End If
                 If person.queue = 1 Then
-                    If Not Data.DBCommon.IsPhysical(_procedureTypeId) Then
+                    If Not Data.DBCommon.ProcedureForPhysical(_procedureTypeId) Then
                         queue = 13
                     End If
                 End If
                 If person.queue = 2 Then
-                    If Not Data.DBCommon.IsPhysical(_procedureTypeId) Then
+                    If Not Data.DBCommon.ProcedureForPhysical(_procedureTypeId) Then
                         queue = 14
                     End If
 

@@ -76,13 +76,13 @@ Partial Public Class ManagerProcedureForm
             ' queue 2 gives 14 only when not physical. Every other case keeps 11.
             Dim queue As Integer = 11
 
-            If managerTeam.queue = 1 AndAlso DBCommon.IsPhysical(_procedureId) Then
+            If managerTeam.queue = 1 AndAlso DBCommon.ProcedureForPhysical(_procedureId) Then
                 queue = 14
             End If
-            If managerTeam.queue = 1 AndAlso Not DBCommon.IsPhysical(_procedureId) Then
+            If managerTeam.queue = 1 AndAlso Not DBCommon.ProcedureForPhysical(_procedureId) Then
                 queue = 13
             End If
-            If managerTeam.queue = 2 AndAlso Not DBCommon.IsPhysical(_procedureId) Then
+            If managerTeam.queue = 2 AndAlso Not DBCommon.ProcedureForPhysical(_procedureId) Then
                 queue = 14
             End If
             Try

@@ -118,12 +118,26 @@ Public Module DBCommon
     End Function
 
     ''' <summary>True for the procedures of a citizen's bankruptcy (restructuring, realization, deceased debtor).</summary>
-    Public Function IsPhysical(ByVal procedureId As Guid) As Boolean
+    Public Function ProcedureForPhysical(ByVal procedureId As Guid) As Boolean
         Select Case GetProcedureType(procedureId)
             Case ManagerProcedureType.DebtRestructuring, ManagerProcedureType.PropertyRealization, ManagerProcedureType.DeceasedDebtor
                 Return True
             Case Else
                 Return False
+        End Select
+    End Function
+
+    ''' <summary>The procedure's abbreviation, as debtor folders and report titles end with it ("…, КП").</summary>
+    Public Function GetShortCurrentProcedureName(ByVal procedureType As ManagerProcedureType) As String
+        Select Case procedureType
+            Case ManagerProcedureType.Observation, ManagerProcedureType.ObservationNew : Return "Н"
+            Case ManagerProcedureType.CompetitiveProceedings, ManagerProcedureType.CompetitiveProceedingsNew : Return "КП"
+            Case ManagerProcedureType.ExternalManagement, ManagerProcedureType.ExternalManagementNew : Return "ВУ"
+            Case ManagerProcedureType.AbsentDebtor, ManagerProcedureType.AbsentDebtorNew : Return "ОД"
+            Case ManagerProcedureType.DebtRestructuring : Return "РД"
+            Case ManagerProcedureType.PropertyRealization : Return "РИ"
+            Case ManagerProcedureType.DeceasedDebtor : Return "УД"
+            Case Else : Throw New NotSupportedException("Данный тип процедуры не поддерживается")
         End Select
     End Function
 

@@ -21,7 +21,7 @@ Public Class ManagerReportExporter
     Public Shared Sub ExportAll()
         Dim procedures As ManagerProcedureDS = ManagerProcedureBO.GetAll(Nothing)
         For Each row As ManagerProcedureDS.ManagerProcedureRow In procedures.ManagerProcedure
-            If OBVEVO.Data.DBCommon.IsPhysical(row.procedure_id) Then
+            If OBVEVO.Data.DBCommon.ProcedureForPhysical(row.procedure_id) Then
                 ExportPersonalProcedure(row, False)
             Else
                 ExportManagerProcedure(row, False)
