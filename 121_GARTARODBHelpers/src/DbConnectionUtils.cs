@@ -75,7 +75,7 @@ namespace GARTARO.DBHelpers
         /// </summary>
         private static IDBConnectionFactory GetDefaultDbConnectionFactory()
         {
-            return new GartaroSettingsDbConnection()
+            return new AmaSettingsDbConnection()
             {
                 UseConnectionPool = UseConnectionPool
             };
@@ -183,14 +183,13 @@ namespace GARTARO.DBHelpers
             builder.Host = connectionSettings.Hostname;
             builder.Port = connectionSettings.Port;
             builder.Database = connectionSettings.DbName;
-            builder.UserName = connectionSettings.Username;
+            builder.Username = connectionSettings.Username;
             builder.Password = connectionSettings.Password;
             builder.ApplicationName = connectionSettings.ApplicationName;
            
             builder.Pooling = connectionSettings.Pooling;
-            // 0 means no connection lifetime limit and no command timeout, so long queries are
-            // never cut off by the client.
-            builder.ConnectionLifeTime = 0;
+            // 0 means no command timeout, so long queries are never cut off by the client. Npgsql
+            // puts no limit on a connection's lifetime, which the old ConnectionLifeTime = 0 asked for.
             builder.CommandTimeout = 0;
 
             // Pool bounds are written only when pooling is on; otherwise the builder defaults stay
