@@ -420,7 +420,7 @@ namespace App.Reports
                 Excel.Range overallCostString = ((Excel._Worksheet)worksheet).get_Range(((Excel._Worksheet)worksheet).Cells[_currentRow, headerColumn], ((Excel._Worksheet)worksheet).Cells[_currentRow + rowCount + duplicatesCount - 1, headerColumn]);
                 overallCostString.Merge(Type.Missing);
                 // Formatting the entire column also applies it to the header and totals rows.
-                overallCostString.EntireColumn.NumberFormat = StringTable.CurrencyFormat;
+                overallCostString.EntireColumn.NumberFormat = StringTable.CurrencyFormat();
                 overallCostString.VerticalAlignment = Excel.XlVAlign.xlVAlignCenter;
                 overallCostString.HorizontalAlignment = Excel.XlHAlign.xlHAlignRight;
                 overallCostString.Value = h.Amount;
@@ -446,7 +446,7 @@ namespace App.Reports
 
                     Excel.Range amountRange = ((Excel._Worksheet)worksheet).get_Range(((Excel._Worksheet)worksheet).Cells[_currentRow, headerColumn + 1], ((Excel._Worksheet)worksheet).Cells[_currentRow + rowSpan, headerColumn + 1]);
                     amountRange.Merge(Type.Missing);
-                    amountRange.EntireColumn.NumberFormat = StringTable.CurrencyFormat;
+                    amountRange.EntireColumn.NumberFormat = StringTable.CurrencyFormat();
                     amountRange.VerticalAlignment = Excel.XlVAlign.xlVAlignBottom;
                     amountRange.HorizontalAlignment = Excel.XlHAlign.xlHAlignRight;
                     amountRange.Value = row.Amount;
