@@ -1,7 +1,7 @@
 #pragma warning disable
 namespace AddressSheets
 {
-    [global::Documents.E("Адрес фактический", "Факт_адрес")]
+    [global::Documents.Caption("Адрес фактический", "Факт_адрес")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class ActualAddress : global::App.Items.AccountSectionBase
     {

@@ -1,7 +1,7 @@
 #pragma warning disable
 namespace AddressSheets
 {
-    [global::Documents.E("Неосновной расчетный счет", "Счета.Неосновной")]
+    [global::Documents.Caption("Неосновной расчетный счет", "Счета.Неосновной")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class AdditionalAccount : global::App.Items.ClosableAccountBase
     {

@@ -1,7 +1,7 @@
 #pragma warning disable
 namespace AddressSheets
 {
-    [global::Documents.E("Счет для задатков", "Счета.Задатки")]
+    [global::Documents.Caption("Счет для задатков", "Счета.Задатки")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class DepositAccount : global::App.Items.ClosableAccountBase
     {

@@ -1,7 +1,7 @@
 #pragma warning disable
 namespace AddressSheets
 {
-    [global::Documents.E("Основной расчетный счет", "Счета.Основной", BeginGroup = true)]
+    [global::Documents.Caption("Основной расчетный счет", "Счета.Основной", BeginGroup = true)]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class MainAccount : global::App.Items.ClosableAccountBase
     {

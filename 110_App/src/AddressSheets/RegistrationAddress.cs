@@ -1,7 +1,7 @@
 #pragma warning disable
 namespace AddressSheets
 {
-    [global::Documents.E("Адрес регистрации", "Рег_адрес")]
+    [global::Documents.Caption("Адрес регистрации", "Рег_адрес")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class RegistrationAddress : global::App.Items.AccountSectionBase
     {

@@ -554,17 +554,17 @@ namespace Api
 			try
 			{
 				sync = new FedresursMessageSync(DbConnectionManager.Connection);
-				sync.add_DebtorProcessed(new Action<int>(this.OnDebtorsQueued));
-				sync.add_BatchStarted(new Action<int>(this.OnMessagesLoaded));
-				sync.add_DebtorProcessed(new Action(this.OnBatchStarted));
-				sync.add_DebtorProcessed(new Action<int, string>(this.OnCaseMessagesLoaded));
-				sync.add_BatchStarted(new Action(this.OnBatchFinished));
-				sync.add_DebtorProcessed(new Action<WebException>(this.OnDatamartWebError));
-				sync.add_UnexpectedFailed(new Action<Exception>(this.OnUnexpectedError));
-				sync.add_DebtorProcessed(new Action<Exception>(this.OnUnexpectedError));
-				// Each add has a matching remove in the finally block with the same event and
-				// delegate type. Keep the two lists in step, or handlers will outlive the call.
-				sync.add_BatchStarted(new Action<Exception>(this.OnUnexpectedError));
+				sync.FoundOuterMessagesEvent += this.OnDebtorsQueued;
+				sync.BatchStarted += this.OnMessagesLoaded;
+				sync.UpdateDbEvent += this.OnBatchStarted;
+				sync.DebtorProcessed += this.OnCaseMessagesLoaded;
+				sync.ProcessFinishedEvent += this.OnBatchFinished;
+				sync.RequestError += this.OnDatamartWebError;
+				sync.UnexpectedFailed += this.OnUnexpectedError;
+				sync.ProcessError += this.OnUnexpectedError;
+				// Each handler added here is removed in the finally block from the same event. Keep
+				// the two lists in step, or handlers will outlive the call.
+				sync.UpdateDbError += this.OnUnexpectedError;
 				int batchSize = 100;
 				List<Guid> list = new List<Guid>();
 				List<DataTransferProcedureInfo> list2 = new List<DataTransferProcedureInfo>();
@@ -624,15 +624,15 @@ namespace Api
 			{
 				if (sync != null)
 				{
-					sync.remove_DebtorProcessed(new Action<int>(this.OnDebtorsQueued));
-					sync.remove_BatchStarted(new Action<int>(this.OnMessagesLoaded));
-					sync.remove_DebtorProcessed(new Action(this.OnBatchStarted));
-					sync.remove_DebtorProcessed(new Action<int, string>(this.OnCaseMessagesLoaded));
-					sync.remove_BatchStarted(new Action(this.OnBatchFinished));
-					sync.remove_DebtorProcessed(new Action<WebException>(this.OnDatamartWebError));
-					sync.remove_UnexpectedFailed(new Action<Exception>(this.OnUnexpectedError));
-					sync.remove_DebtorProcessed(new Action<Exception>(this.OnUnexpectedError));
-					sync.remove_BatchStarted(new Action<Exception>(this.OnUnexpectedError));
+					sync.FoundOuterMessagesEvent -= this.OnDebtorsQueued;
+					sync.BatchStarted -= this.OnMessagesLoaded;
+					sync.UpdateDbEvent -= this.OnBatchStarted;
+					sync.DebtorProcessed -= this.OnCaseMessagesLoaded;
+					sync.ProcessFinishedEvent -= this.OnBatchFinished;
+					sync.RequestError -= this.OnDatamartWebError;
+					sync.UnexpectedFailed -= this.OnUnexpectedError;
+					sync.ProcessError -= this.OnUnexpectedError;
+					sync.UpdateDbError -= this.OnUnexpectedError;
 				}
 			}
 		}

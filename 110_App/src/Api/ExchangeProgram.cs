@@ -580,8 +580,8 @@ namespace Api
         /// </summary>
         static void TraceSolverMessages(object name)
         {
-            // Runs on a background thread. Reading stdin until the exact cancel phrase, it ends
-            // quietly at end of input or when the thread is aborted.
+            // Runs on a background thread. Reading stdin until the exact line "cancel", which the
+            // desktop program writes, it ends quietly at end of input or when the thread is aborted.
             string consoleInput = string.Empty;
             // The wait for readiness matters: the cancel phrase may arrive before StartSync, and
             // solver is only usable after the event is set.
@@ -598,7 +598,7 @@ namespace Api
                         return;
                     }
                 }
-                while (consoleInput != "Отмена!Отмена!Отмена!");
+                while (consoleInput != "cancel");
                 // ждем готовности менеджера обмена принять отмену
                 if (WaitHandle.WaitAny(new WaitHandle[] { watiCancelInputEvent }) == 0)
                 {

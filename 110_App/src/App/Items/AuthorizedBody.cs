@@ -5,7 +5,7 @@ using System.Runtime.InteropServices;
 
 namespace App.Items
 {
-    [Documents.FieldCaption("Уполномоченный орган", "Уполномоченный_орган")]
+    [Documents.Caption("Уполномоченный орган", "Уполномоченный_орган")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class AuthorizedBody : App.Calendar.Refresh.PartyBase
     {

@@ -6,19 +6,19 @@ namespace App.Items
     public abstract class ClosableAccountBase : global::App.Rendering.BankAccountBase
     {
         
-        [global::App.Reporting2.FormFieldAttribute(0, "Дата_закрытия", "________________"), global::Documents.E("Дата закрытия")]
+        [global::App.Reporting2.FormFieldAttribute(0, "Дата_закрытия", "________________"), global::Documents.Caption("Дата закрытия")]
         protected global::App.Adapters.XmlFieldElement ClosingDate;
         
-        [global::App.Reporting2.FormFieldAttribute(0, "ИНН_банка", "________________"), global::Documents.E("ИНН банка")]
+        [global::App.Reporting2.FormFieldAttribute(0, "ИНН_банка", "________________"), global::Documents.Caption("ИНН банка")]
         protected global::App.Adapters.XmlFieldElement BankInn;
         
-        [global::App.Reporting2.FormFieldAttribute(0, "КПП_банка", "________________"), global::Documents.E("КПП банка")]
+        [global::App.Reporting2.FormFieldAttribute(0, "КПП_банка", "________________"), global::Documents.Caption("КПП банка")]
         protected global::App.Adapters.XmlFieldElement BankKpp;
         
-        [global::App.Reporting2.FormFieldAttribute(0, "ОГРН_банка", "________________"), global::Documents.E("ОГРН банка")]
+        [global::App.Reporting2.FormFieldAttribute(0, "ОГРН_банка", "________________"), global::Documents.Caption("ОГРН банка")]
         protected global::App.Adapters.XmlFieldElement BankOgrn;
         
-        [global::App.Reporting2.FormFieldAttribute(0, "Адрес_банка", "________________"), global::Documents.E("", true)]
+        [global::App.Reporting2.FormFieldAttribute(0, "Адрес_банка", "________________"), global::Documents.Caption("", true)]
         protected global::App.Adapters.XmlFieldElement BankAddress;
         
         public ClosableAccountBase(string name, global::App.Appointments.ToggleState state, string caption) : 

@@ -6,7 +6,7 @@ using System.Runtime.InteropServices;
 namespace App.Items
 {
     // Суд
-    [Documents.FieldCaption("Cуд", "Суд")]
+    [Documents.Caption("Cуд", "Суд")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class Court : App.Calendar.Refresh.PartyBase
     {

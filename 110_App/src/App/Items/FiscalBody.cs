@@ -5,7 +5,7 @@ using System.Runtime.InteropServices;
 
 namespace App.Items
 {
-    [Documents.FieldCaption("Фискальный орган", "Фискальный_орган")]
+    [Documents.Caption("Фискальный орган", "Фискальный_орган")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class FiscalBody : App.Calendar.Refresh.PartyBase
     {

@@ -1,7 +1,7 @@
 #pragma warning disable
 namespace App.Items
 {
-    [global::Documents.E("Домашний адрес", "Дом_адрес")]
+    [global::Documents.Caption("Домашний адрес", "Дом_адрес")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class HomeAddress : global::App.Calendar.Refresh.AddressBase
     {

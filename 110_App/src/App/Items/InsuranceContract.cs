@@ -1,7 +1,7 @@
 #pragma warning disable
 namespace App.Items
 {
-    [global::Documents.E("Договор страхования", "Страховка")]
+    [global::Documents.Caption("Договор страхования", "Страховка")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class InsuranceContract : global::App.Calendar.Refresh.InsurerForm
     {

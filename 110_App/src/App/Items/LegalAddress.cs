@@ -1,7 +1,7 @@
 #pragma warning disable
 namespace App.Items
 {
-    [global::Documents.E("Юридический адрес", "Юр_адрес")]
+    [global::Documents.Caption("Юридический адрес", "Юр_адрес")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class LegalAddress : global::App.Calendar.Refresh.AddressBase
     {

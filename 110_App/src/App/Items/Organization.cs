@@ -5,7 +5,7 @@ using System.Runtime.InteropServices;
 
 namespace App.Items
 {
-    [Documents.FieldCaption("Организация", "Организация")]
+    [Documents.Caption("Организация", "Организация")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class Organization : App.Calendar.Refresh.PartyBase
     {

@@ -1,7 +1,7 @@
 #pragma warning disable
 namespace App.Items
 {
-    [global::Documents.E("Залоговый счет", "Счета.Залоги")]
+    [global::Documents.Caption("Залоговый счет", "Счета.Залоги")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class PledgeAccount : global::App.Rendering.BankAccountBase
     {

@@ -6,7 +6,7 @@ using System.Runtime.InteropServices;
 namespace App.Items
 {
     // Печатный орган
-    [Documents.FieldCaption("Печатный орган", "Газета")]
+    [Documents.Caption("Печатный орган", "Газета")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class PrintingBody : App.Calendar.Refresh.PartyBase
     {

@@ -1,7 +1,7 @@
 #pragma warning disable
 namespace App.Items
 {
-    [global::Documents.E("Счет (изъятое жилье)", "Счета.Изъятое_жилье")]
+    [global::Documents.Caption("Счет (изъятое жилье)", "Счета.Изъятое_жилье")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class SeizedHousingAccount : global::App.Rendering.BankAccountBase
     {

@@ -6,7 +6,7 @@ using System.Runtime.InteropServices;
 namespace App.Items
 {
     // Саморегулируемая организация
-    [Documents.FieldCaption("Саморегулируемая организация", "СРО")]
+    [Documents.Caption("Саморегулируемая организация", "СРО")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class SelfRegulatoryOrganization : App.Calendar.Refresh.PartyBase
     {

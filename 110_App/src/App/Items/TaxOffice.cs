@@ -6,12 +6,12 @@ using System.Runtime.InteropServices;
 namespace App.Items
 {
     // Налоговая инспекция
-    [Documents.FieldCaption("Налоговая инспекция", "ИФНС")]
+    [Documents.Caption("Налоговая инспекция", "ИФНС")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class TaxOffice : App.Calendar.Refresh.PartyBase
     {
         [App.Reporting2.FormField(0L, "Код", "________________")]
-        [Documents.FieldCaption("Код")]
+        [Documents.Caption("Код")]
         protected App.Adapters.XmlFieldElement Code;
 
         [SpecialName]

@@ -1,33 +1,33 @@
 #pragma warning disable
 namespace App.Rendering
 {
-    [global::Documents.E("Банковские реквизиты", "Банк_реквизиты")]
+    [global::Documents.Caption("Банковские реквизиты", "Банк_реквизиты")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class BankDetails : global::Addresses.BaseForm
     {
         
-        [global::App.Reporting2.FormFieldAttribute(863, "Номер_счета", "________________"), global::Documents.E("Номер счета АУ")]
+        [global::App.Reporting2.FormFieldAttribute(863, "Номер_счета", "________________"), global::Documents.Caption("Номер счета АУ")]
         protected global::App.Adapters.XmlFieldElement AccountNumber;
         
-        [global::App.Reporting2.FormFieldAttribute(864, "Банк", "________________"), global::Documents.E("Наименование банка")]
+        [global::App.Reporting2.FormFieldAttribute(864, "Банк", "________________"), global::Documents.Caption("Наименование банка")]
         protected global::App.Adapters.XmlFieldElement BankName;
         
-        [global::App.Reporting2.FormFieldAttribute(865, "КС_банка", "________________"), global::Documents.E("КС банка")]
+        [global::App.Reporting2.FormFieldAttribute(865, "КС_банка", "________________"), global::Documents.Caption("КС банка")]
         protected global::App.Adapters.XmlFieldElement CorrespondentAccount;
         
-        [global::App.Reporting2.FormFieldAttribute(866, "БИК_банка", "________________"), global::Documents.E("БИК банка")]
+        [global::App.Reporting2.FormFieldAttribute(866, "БИК_банка", "________________"), global::Documents.Caption("БИК банка")]
         protected global::App.Adapters.XmlFieldElement Bik;
         
-        [global::App.Reporting2.FormFieldAttribute(867, "ИНН_банка", "________________"), global::Documents.E("ИНН банка")]
+        [global::App.Reporting2.FormFieldAttribute(867, "ИНН_банка", "________________"), global::Documents.Caption("ИНН банка")]
         protected global::App.Adapters.XmlFieldElement BankInn;
         
-        [global::App.Reporting2.FormFieldAttribute(868, "КПП_банка", "________________"), global::Documents.E("КПП банка")]
+        [global::App.Reporting2.FormFieldAttribute(868, "КПП_банка", "________________"), global::Documents.Caption("КПП банка")]
         protected global::App.Adapters.XmlFieldElement BankKpp;
         
-        [global::App.Reporting2.FormFieldAttribute(869, "ОГРН_банка", "________________"), global::Documents.E("ОГРН банка")]
+        [global::App.Reporting2.FormFieldAttribute(869, "ОГРН_банка", "________________"), global::Documents.Caption("ОГРН банка")]
         protected global::App.Adapters.XmlFieldElement BankOgrn;
         
-        [global::App.Reporting2.FormFieldAttribute(870, "Адрес_банка", "________________"), global::Documents.E("", true)]
+        [global::App.Reporting2.FormFieldAttribute(870, "Адрес_банка", "________________"), global::Documents.Caption("", true)]
         protected global::App.Adapters.XmlFieldElement BankAddress;
         
         protected internal static long[] FieldIds = new long[] {

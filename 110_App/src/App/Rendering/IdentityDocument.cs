@@ -1,24 +1,24 @@
 #pragma warning disable
 namespace App.Rendering
 {
-    [global::Documents.E("Паспортные данные", "Паспорт")]
+    [global::Documents.Caption("Паспортные данные", "Паспорт")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class IdentityDocument : global::Addresses.BaseForm
     {
         
-        [global::App.Reporting2.FormFieldAttribute(0, "Серия", "____"), global::Documents.E("Серия")]
+        [global::App.Reporting2.FormFieldAttribute(0, "Серия", "____"), global::Documents.Caption("Серия")]
         protected global::App.Adapters.XmlFieldElement Series;
         
-        [global::App.Reporting2.FormFieldAttribute(0, "Номер", "________"), global::Documents.E("Номер")]
+        [global::App.Reporting2.FormFieldAttribute(0, "Номер", "________"), global::Documents.Caption("Номер")]
         protected global::App.Adapters.XmlFieldElement Number;
         
-        [global::App.Reporting2.FormFieldAttribute(0, "Выдан", "________________"), global::Documents.E("Выдан")]
+        [global::App.Reporting2.FormFieldAttribute(0, "Выдан", "________________"), global::Documents.Caption("Выдан")]
         protected global::App.Adapters.XmlFieldElement IssuedBy;
         
-        [global::App.Reporting2.FormFieldAttribute(0, "Место_рождения", "________________"), global::Documents.E("Место рождения")]
+        [global::App.Reporting2.FormFieldAttribute(0, "Место_рождения", "________________"), global::Documents.Caption("Место рождения")]
         protected global::App.Adapters.XmlFieldElement BirthPlace;
         
-        [global::App.Reporting2.FormFieldAttribute(0, "Дата_рождения", "________________"), global::Documents.E("Дата рождения")]
+        [global::App.Reporting2.FormFieldAttribute(0, "Дата_рождения", "________________"), global::Documents.Caption("Дата рождения")]
         protected global::App.Adapters.XmlFieldElement BirthDate;
         
         protected internal static long[] FieldIds = new long[0];

@@ -1,96 +1,96 @@
 #pragma warning disable
 namespace App.Rendering
 {
-    [global::Documents.E("Управляющий", "Управляющий")]
+    [global::Documents.Caption("Управляющий", "Управляющий")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class Manager2 : global::Addresses.BaseForm
     {
         
-        [global::App.Reporting2.FormFieldAttribute(401, "Фамилия", "________"), global::Documents.E("Фамилия")]
+        [global::App.Reporting2.FormFieldAttribute(401, "Фамилия", "________"), global::Documents.Caption("Фамилия")]
         protected global::App.Adapters.XmlFieldElement LastName;
         
-        [global::App.Reporting2.FormFieldAttribute(402, "Имя", "________"), global::Documents.E("Имя")]
+        [global::App.Reporting2.FormFieldAttribute(402, "Имя", "________"), global::Documents.Caption("Имя")]
         protected global::App.Adapters.XmlFieldElement FirstName;
         
-        [global::App.Reporting2.FormFieldAttribute(403, "Отчество", "________"), global::Documents.E("Отчество")]
+        [global::App.Reporting2.FormFieldAttribute(403, "Отчество", "________"), global::Documents.Caption("Отчество")]
         protected global::App.Adapters.XmlFieldElement MiddleName;
         
-        [global::App.Reporting2.FormFieldAttribute(45, "ФИО", "________________________"), global::Documents.E("ФИО")]
+        [global::App.Reporting2.FormFieldAttribute(45, "ФИО", "________________________"), global::Documents.Caption("ФИО")]
         protected global::App.Adapters.XmlFieldElement FullName;
         
-        [global::App.Reporting2.FormFieldAttribute(39, "ИО_Фамилия", "____________"), global::Documents.E("И.О. Фамилия")]
+        [global::App.Reporting2.FormFieldAttribute(39, "ИО_Фамилия", "____________"), global::Documents.Caption("И.О. Фамилия")]
         protected global::App.Adapters.XmlFieldElement InitialsLastName;
         
-        [global::App.Reporting2.FormFieldAttribute(783, "Фамилия_ИО", "____________"), global::Documents.E("Фамилия И.О.")]
+        [global::App.Reporting2.FormFieldAttribute(783, "Фамилия_ИО", "____________"), global::Documents.Caption("Фамилия И.О.")]
         protected global::App.Adapters.XmlFieldElement LastNameInitials;
         
-        [global::App.Reporting2.FormFieldAttribute(497, "ФИО.Род", "____________"), global::Documents.E("ФИО (род. пад.)")]
+        [global::App.Reporting2.FormFieldAttribute(497, "ФИО.Род", "____________"), global::Documents.Caption("ФИО (род. пад.)")]
         protected global::App.Adapters.XmlFieldElement GenitiveName;
         
-        [global::App.Reporting2.FormFieldAttribute(577, "ФИО.Дат", "____________"), global::Documents.E("ФИО (дат. пад.)")]
+        [global::App.Reporting2.FormFieldAttribute(577, "ФИО.Дат", "____________"), global::Documents.Caption("ФИО (дат. пад.)")]
         protected global::App.Adapters.XmlFieldElement DativeName;
         
-        [global::App.Reporting2.FormFieldAttribute(578, "ФИО.Твор", "____________"), global::Documents.E("ФИО (твор. пад.)")]
+        [global::App.Reporting2.FormFieldAttribute(578, "ФИО.Твор", "____________"), global::Documents.Caption("ФИО (твор. пад.)")]
         protected global::App.Adapters.XmlFieldElement InstrumentalName;
         
-        [global::App.Reporting2.FormFieldAttribute(404, "ИНН", "________________"), global::Documents.E("", true)]
+        [global::App.Reporting2.FormFieldAttribute(404, "ИНН", "________________"), global::Documents.Caption("", true)]
         protected global::App.Adapters.XmlFieldElement Inn;
         
-        [global::App.Reporting2.FormFieldAttribute(516, "СНИЛС", "________________"), global::Documents.E("СНИЛС")]
+        [global::App.Reporting2.FormFieldAttribute(516, "СНИЛС", "________________"), global::Documents.Caption("СНИЛС")]
         protected global::App.Adapters.XmlFieldElement Snils;
         
-        [global::App.Reporting2.FormFieldAttribute(880, "Регистрационный_номер_Росреестр", "______"), global::Documents.E("Регистрационный номер в Росреестре")]
+        [global::App.Reporting2.FormFieldAttribute(880, "Регистрационный_номер_Росреестр", "______"), global::Documents.Caption("Регистрационный номер в Росреестре")]
         protected global::App.Adapters.XmlFieldElement RegistrationNumber;
         
         protected global::App.Rendering.PassportDataForm passportData = null;
         
         protected global::App.Rendering.BankDetails bankDetails = null;
         
-        [global::Documents.E("Sep1", "Sep1", global::Documents.d.A)]
+        [global::Documents.Caption("Sep1", "Sep1", global::Documents.d.A)]
         private object separator1 = null;
         
         protected global::App.Items.LegalAddress legalAddress = null;
         
         protected global::App.Items.HomeAddress homeAddress = null;
         
-        [global::App.Reporting2.FormFieldAttribute(4, "Раб_Адрес", "________________"), global::Documents.E("Рабочий адрес")]
+        [global::App.Reporting2.FormFieldAttribute(4, "Раб_Адрес", "________________"), global::Documents.Caption("Рабочий адрес")]
         protected global::App.Adapters.XmlFieldElement WorkAddress;
         
-        [global::App.Reporting2.FormFieldAttribute(78, "Почт_Адрес", "________________"), global::Documents.E("Почтовый адрес")]
+        [global::App.Reporting2.FormFieldAttribute(78, "Почт_Адрес", "________________"), global::Documents.Caption("Почтовый адрес")]
         protected global::App.Adapters.XmlFieldElement PostalAddress;
         
-        [global::App.Reporting2.FormFieldAttribute(32, "Факс", "________"), global::Documents.E("", true)]
+        [global::App.Reporting2.FormFieldAttribute(32, "Факс", "________"), global::Documents.Caption("", true)]
         protected global::App.Adapters.XmlFieldElement Fax;
         
-        [global::App.Reporting2.FormFieldAttribute(44, "Телефон", "______"), global::Documents.E("Телефон")]
+        [global::App.Reporting2.FormFieldAttribute(44, "Телефон", "______"), global::Documents.Caption("Телефон")]
         protected global::App.Adapters.XmlFieldElement Phone;
         
-        [global::App.Reporting2.FormFieldAttribute(229, "Сотовый", "____________"), global::Documents.E("Сотовый телефон")]
+        [global::App.Reporting2.FormFieldAttribute(229, "Сотовый", "____________"), global::Documents.Caption("Сотовый телефон")]
         protected global::App.Adapters.XmlFieldElement Mobile;
         
-        [global::App.Reporting2.FormFieldAttribute(537, "Эл_почта", "________"), global::Documents.E("Электронная почта")]
+        [global::App.Reporting2.FormFieldAttribute(537, "Эл_почта", "________"), global::Documents.Caption("Электронная почта")]
         protected global::App.Adapters.XmlFieldElement Email;
         
-        [global::App.Reporting2.FormFieldAttribute(773, "Контактный_номер", ""), global::Documents.E("Контактный номер")]
+        [global::App.Reporting2.FormFieldAttribute(773, "Контактный_номер", ""), global::Documents.Caption("Контактный номер")]
         protected global::App.Adapters.XmlFieldElement ContactNumber;
         
-        [global::App.Reporting2.FormFieldAttribute(621, "Контактные_данные", ""), global::Documents.E("Контактные данные")]
+        [global::App.Reporting2.FormFieldAttribute(621, "Контактные_данные", ""), global::Documents.Caption("Контактные данные")]
         protected global::App.Adapters.XmlFieldElement ContactDetails;
         
-        [global::Documents.E("Sep2", "Sep2", global::Documents.d.A)]
+        [global::Documents.Caption("Sep2", "Sep2", global::Documents.d.A)]
         private object separator2 = null;
         
         protected global::App.Rendering.SroMembership sroMembership = null;
         
         protected global::App.Items.InsuranceContract insuranceContract = null;
         
-        [global::App.Reporting2.FormFieldAttribute(75, "Подготовка", "____________"), global::Documents.E("Свидетельство о подготовке")]
+        [global::App.Reporting2.FormFieldAttribute(75, "Подготовка", "____________"), global::Documents.Caption("Свидетельство о подготовке")]
         protected global::App.Adapters.XmlFieldElement TrainingCertificate;
         
-        [global::App.Reporting2.FormFieldAttribute(746, "Таблица_сведения_об_управляющем", "________________________"), global::Documents.E("Таблица сведения об арбитражном управляющем")]
+        [global::App.Reporting2.FormFieldAttribute(746, "Таблица_сведения_об_управляющем", "________________________"), global::Documents.Caption("Таблица сведения об арбитражном управляющем")]
         protected global::App.Adapters.XmlFieldElement ManagerTable;
         
-        [global::App.Reporting2.FormFieldAttribute(760, "Факсимиле_подписи_АУ", ""), global::Documents.E("Факсимиле подписи АУ")]
+        [global::App.Reporting2.FormFieldAttribute(760, "Факсимиле_подписи_АУ", ""), global::Documents.Caption("Факсимиле подписи АУ")]
         protected global::App.Adapters.XmlFieldElement SignatureImage;
         
         protected static long[] FieldIds = new long[] {

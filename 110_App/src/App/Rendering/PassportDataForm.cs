@@ -1,24 +1,24 @@
 #pragma warning disable
 namespace App.Rendering
 {
-    [global::Documents.E("Паспортные данные", "Паспорт")]
+    [global::Documents.Caption("Паспортные данные", "Паспорт")]
     [System.Runtime.InteropServices.ComVisible(true)]
     public class PassportDataForm : global::Addresses.BaseForm
     {
         
-        [global::App.Reporting2.FormFieldAttribute(63, "Серия", "____"), global::Documents.E("Серия паспорта")]
+        [global::App.Reporting2.FormFieldAttribute(63, "Серия", "____"), global::Documents.Caption("Серия паспорта")]
         protected global::App.Adapters.XmlFieldElement Series;
         
-        [global::App.Reporting2.FormFieldAttribute(64, "Номер", "________"), global::Documents.E("Номер паспорта")]
+        [global::App.Reporting2.FormFieldAttribute(64, "Номер", "________"), global::Documents.Caption("Номер паспорта")]
         protected global::App.Adapters.XmlFieldElement Number;
         
-        [global::App.Reporting2.FormFieldAttribute(65, "Выдан", "________________"), global::Documents.E("Орган выдачи паспорта")]
+        [global::App.Reporting2.FormFieldAttribute(65, "Выдан", "________________"), global::Documents.Caption("Орган выдачи паспорта")]
         protected global::App.Adapters.XmlFieldElement IssuedBy;
         
-        [global::App.Reporting2.FormFieldAttribute(878, "Код_подразделения", "______"), global::Documents.E("Код подразделения")]
+        [global::App.Reporting2.FormFieldAttribute(878, "Код_подразделения", "______"), global::Documents.Caption("Код подразделения")]
         protected global::App.Adapters.XmlFieldElement DivisionCode;
         
-        [global::App.Reporting2.FormFieldAttribute(879, "Дата_выдачи", "__.__.____ г."), global::Documents.E("Дата выдачи")]
+        [global::App.Reporting2.FormFieldAttribute(879, "Дата_выдачи", "__.__.____ г."), global::Documents.Caption("Дата выдачи")]
         protected global::App.Adapters.XmlFieldElement IssueDate;
         
         protected internal static long[] FieldIds = new long[] {

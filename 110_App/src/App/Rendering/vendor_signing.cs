@@ -6,7 +6,7 @@ namespace App.Rendering
 	/// Form group for the marriage certificate. Its field ids 809–812 are also listed in FieldIds,
 	/// so SpouseData can gather them without reading attributes.
 	/// </summary>
-	[global::Documents.FieldCaption("Свидетельство о заключении брака", "Свид_закл_брака")]
+	[global::Documents.Caption("Свидетельство о заключении брака", "Свид_закл_брака")]
 	[global::System.Runtime.InteropServices.ComVisible(true)]
 	public class MarriageCertificate : global::Addresses.BaseForm
 	{
@@ -14,19 +14,19 @@ namespace App.Rendering
 		/// Each FormField carries a numeric id, the template field name and the placeholder text.
 		/// </summary>
 		[global::App.Reporting2.FormField(809L, "Дата_закл_брака", "________________________")]
-		[global::Documents.FieldCaption("Дата заключения брака")]
+		[global::Documents.Caption("Дата заключения брака")]
 		protected global::App.Adapters.XmlFieldElement MarriageDate;
 
 		[global::App.Reporting2.FormField(810L, "Серия", "________________________")]
-		[global::Documents.FieldCaption("Серия свидетельства о заключении брака")]
+		[global::Documents.Caption("Серия свидетельства о заключении брака")]
 		protected global::App.Adapters.XmlFieldElement Series;
 
 		[global::App.Reporting2.FormField(811L, "Номер", "________________________")]
-		[global::Documents.FieldCaption("Номер свидетельства о заключении брака")]
+		[global::Documents.Caption("Номер свидетельства о заключении брака")]
 		protected global::App.Adapters.XmlFieldElement Number;
 
 		[global::App.Reporting2.FormField(812L, "Выдано", "________________________")]
-		[global::Documents.FieldCaption("Кем выдано свидетельство")]
+		[global::Documents.Caption("Кем выдано свидетельство")]
 		protected global::App.Adapters.XmlFieldElement IssuedBy;
 
 		/// <summary>
@@ -45,24 +45,24 @@ namespace App.Rendering
 	/// Form group for the divorce certificate, ids 814–817. Ids 813 and 818 belong to the "full"
 	/// certificate fields on SpouseData, not to this class.
 	/// </summary>
-	[global::Documents.FieldCaption("Свидетельство о расторжении брака","Свид_раст_брака")]
+	[global::Documents.Caption("Свидетельство о расторжении брака","Свид_раст_брака")]
 	[System.Runtime.InteropServices.ComVisible(true)]
 	public class DivorceCertificate : global::Addresses.BaseForm
 	{
 		[global::App.Reporting2.FormField(814L, "Дата_раст_брака", "________________________")]
-		[global::Documents.FieldCaption("Дата расторжения брака")]
+		[global::Documents.Caption("Дата расторжения брака")]
 		protected global::App.Adapters.XmlFieldElement DivorceDate;
 
 		[global::App.Reporting2.FormField(815L, "Серия", "________________________")]
-		[global::Documents.FieldCaption("Серия свидетельства о расторжении брака")]
+		[global::Documents.Caption("Серия свидетельства о расторжении брака")]
 		protected global::App.Adapters.XmlFieldElement Series;
 
 		[global::App.Reporting2.FormField(816L, "Номер", "________________________")]
-		[global::Documents.FieldCaption("Номер свидетельства о расторжении брака")]
+		[global::Documents.Caption("Номер свидетельства о расторжении брака")]
 		protected global::App.Adapters.XmlFieldElement Number;
 
 		[global::App.Reporting2.FormField(817L, "Выдано", "________________________")]
-		[global::Documents.FieldCaption("Кем выдано свидетельство")]
+		[global::Documents.Caption("Кем выдано свидетельство")]
 		protected global::App.Adapters.XmlFieldElement IssuedBy;
 
 		/// <summary>
@@ -80,12 +80,12 @@ namespace App.Rendering
 	/// <summary>
 	/// BeginGroup starts a new group for the spouse block in the field list.
 	/// </summary>
-	[global::Documents.FieldCaption("Данные о супруге", "Данные_о_супруге", BeginGroup=true)]
+	[global::Documents.Caption("Данные о супруге", "Данные_о_супруге", BeginGroup=true)]
 	[System.Runtime.InteropServices.ComVisible(true)]
 	public class SpouseData : global::Addresses.BaseForm
 	{
 		[global::App.Reporting2.FormField(793L, "ФИО_полностью", "____________")]
-		[global::Documents.FieldCaption("ФИО (полностью)")]
+		[global::Documents.Caption("ФИО (полностью)")]
 		protected global::App.Adapters.XmlFieldElement FullName;
 
 		/// <summary>
@@ -95,19 +95,19 @@ namespace App.Rendering
 		protected FullNameForm IdentityDocuments;
 
 		[global::App.Reporting2.FormField(800L, "ИНН", "____________")]
-		[global::Documents.FieldCaption("ИНН супруга")]
+		[global::Documents.Caption("ИНН супруга")]
 		protected global::App.Adapters.XmlFieldElement Inn;
 
 		[global::App.Reporting2.FormField(827L, "СНИЛС", "____________")]
-		[global::Documents.FieldCaption("СНИЛС супруга")]
+		[global::Documents.Caption("СНИЛС супруга")]
 		protected global::App.Adapters.XmlFieldElement Snils;
 
 		[global::App.Reporting2.FormField(801L, "Адрес_регистрации_супруга", "____________")]
-		[global::Documents.FieldCaption("Адрес регистрации супруга")]
+		[global::Documents.Caption("Адрес регистрации супруга")]
 		protected global::App.Adapters.XmlFieldElement RegistrationAddress;
 
 		[global::App.Reporting2.FormField(808L, "Паспортные_данные_полностью", "________")]
-		[global::Documents.FieldCaption("Паспортные данные (полностью)")]
+		[global::Documents.Caption("Паспортные данные (полностью)")]
 		protected global::App.Adapters.XmlFieldElement PassportData;
 
 		protected PassportForm RegistrationDocuments;
@@ -116,19 +116,19 @@ namespace App.Rendering
 		/// BeginGroup here starts a separate certificate group inside the spouse block.
 		/// </summary>
 		[global::App.Reporting2.FormField(813L, "Свид_о_заключении_брака_полностью", "________________________")]
-		[global::Documents.FieldCaption("Свидетельство о заключении брака (полностью)", BeginGroup=true)]
+		[global::Documents.Caption("Свидетельство о заключении брака (полностью)", BeginGroup=true)]
 		protected global::App.Adapters.XmlFieldElement MarriageCertificateFull;
 
 		protected MarriageCertificate MarriageCertificateRecord;
 
 		[global::App.Reporting2.FormField(818L, "Свид_о_расторжении_брака_полностью", "________________________")]
-		[global::Documents.FieldCaption("Свидетельство о расторжении брака (полностью)")]
+		[global::Documents.Caption("Свидетельство о расторжении брака (полностью)")]
 		protected global::App.Adapters.XmlFieldElement DivorceCertificateFull;
 
 		protected DivorceCertificate DivorceCertificateRecord;
 
 		[global::App.Reporting2.FormField(824L, "Брачный_договор", "________________________")]
-		[global::Documents.FieldCaption("Брачный договор")]
+		[global::Documents.Caption("Брачный договор")]
 		protected global::App.Adapters.XmlFieldElement MarriageContract;
 
 		/// <summary>

@@ -12,27 +12,27 @@ namespace App.Calendar.Refresh
     public abstract class AddressBase : Addresses.BaseForm
     {
         [App.Appointments.Element("Индекс", "________")]
-        [Documents.FieldCaption("Индекс")]
+        [Documents.Caption("Индекс")]
         protected App.Adapters.XmlFieldElement PostcodeField;
 
         [App.Appointments.Element("Регион", "________")]
-        [Documents.FieldCaption("Регион")]
+        [Documents.Caption("Регион")]
         protected App.Adapters.XmlFieldElement RegionField;
 
         [App.Appointments.Element("Город", "г. ______")]
-        [Documents.FieldCaption("Город")]
+        [Documents.Caption("Город")]
         protected App.Adapters.XmlFieldElement CityField;
 
         [App.Appointments.Element("Улица", "________________________")]
-        [Documents.FieldCaption("Улица")]
+        [Documents.Caption("Улица")]
         protected App.Adapters.XmlFieldElement StreetField;
 
         [App.Reporting2.FormField(0L, "Полный", "________________________")]
-        [Documents.FieldCaption("", true)]
+        [Documents.Caption("", true)]
         protected App.Adapters.XmlFieldElement FullAddress;
 
         [App.Reporting2.FormField(0L, "Полный_новый", "________________________")]
-        [Documents.FieldCaption("Полный (новый формат)")]
+        [Documents.Caption("Полный (новый формат)")]
         protected App.Adapters.XmlFieldElement FullNewFormatAddress;
 
         public AddressBase(string name, App.Appointments.ToggleState state, string title)

@@ -9,28 +9,28 @@ using System.Runtime.InteropServices;
 namespace App.Calendar.Refresh
 {
     // Вопрос повестки дня
-    [Documents.FieldCaption("Вопрос повестки дня", "Вопрос")]
+    [Documents.Caption("Вопрос повестки дня", "Вопрос")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class AgendaItem2 : Addresses.BaseForm
     {
         [App.Reporting2.FormField(508L, "Название", "________________________")]
-        [Documents.FieldCaption("Название")]
+        [Documents.Caption("Название")]
         protected App.Adapters.XmlFieldElement Title;
 
         [App.Reporting2.FormField(498L, "Тип_бюллетеня", "________________")]
-        [Documents.FieldCaption("Тип бюллетеня")]
+        [Documents.Caption("Тип бюллетеня")]
         protected App.Adapters.XmlFieldElement BulletinType;
 
         [App.Reporting2.FormField(499L, "Номер_вопроса", "________________")]
-        [Documents.FieldCaption("Номер вопроса для голосования")]
+        [Documents.Caption("Номер вопроса для голосования")]
         protected App.Adapters.XmlFieldElement QuestionNumber;
 
         [App.Reporting2.FormField(500L, "Формулировка_решения", "________________________")]
-        [Documents.FieldCaption("Формулировка решения по вопросу")]
+        [Documents.Caption("Формулировка решения по вопросу")]
         protected App.Adapters.XmlFieldElement DecisionWording;
 
         [App.Reporting2.FormField(510L, "Варианты_решения", "________________________")]
-        [Documents.FieldCaption("Таблица с вариантами решения", "AddBookMarkAgendaVariants")]
+        [Documents.Caption("Таблица с вариантами решения", "AddBookMarkAgendaVariants")]
         protected App.Adapters.XmlFieldElement VariantsTable;
 
         public static bool ContainsDefaultValue(ArrayList values)

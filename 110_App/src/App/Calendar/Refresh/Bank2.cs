@@ -5,24 +5,24 @@ using System.Runtime.InteropServices;
 
 namespace App.Calendar.Refresh
 {
-    [Documents.FieldCaption("Банк", "Банк")]
+    [Documents.Caption("Банк", "Банк")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class Bank2 : Addresses.BaseForm
     {
         [App.Reporting2.FormField(23L, "Имя", "________________")]
-        [Documents.FieldCaption("Имя")]
+        [Documents.Caption("Имя")]
         protected App.Adapters.XmlFieldElement Name10;
 
         [App.Reporting2.FormField(431L, "Имя.Род", "________________")]
-        [Documents.FieldCaption("Имя (род. падеж)")]
+        [Documents.Caption("Имя (род. падеж)")]
         protected App.Adapters.XmlFieldElement GenitiveName;
 
         [App.Reporting2.FormField(3L, "Адрес", "________________")]
-        [Documents.FieldCaption("Адрес")]
+        [Documents.Caption("Адрес")]
         protected App.Adapters.XmlFieldElement Address;
 
         [App.Reporting2.FormField(857L, "Почтовый_адрес", "________________")]
-        [Documents.FieldCaption("Почтовый адрес")]
+        [Documents.Caption("Почтовый адрес")]
         protected App.Adapters.XmlFieldElement PostalAddress;
 
         public Bank2()

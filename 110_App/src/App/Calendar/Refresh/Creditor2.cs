@@ -5,28 +5,28 @@ using System.Runtime.InteropServices;
 
 namespace App.Calendar.Refresh
 {
-    [Documents.FieldCaption("Кредитор", "Кредитор")]
+    [Documents.Caption("Кредитор", "Кредитор")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class Creditor2 : Addresses.BaseForm
     {
         [App.Reporting2.FormField(0L, "Имя", "________________")]
-        [Documents.FieldCaption("Имя")]
+        [Documents.Caption("Имя")]
         protected App.Adapters.XmlFieldElement Name7;
 
         [App.Reporting2.FormField(0L, "Имя.Род", "________________")]
-        [Documents.FieldCaption("Имя (род. падеж)")]
+        [Documents.Caption("Имя (род. падеж)")]
         protected App.Adapters.XmlFieldElement GenitiveName;
 
         [App.Reporting2.FormField(0L, "Кредитор_или_руководитель.Дат", "________________")]
-        [Documents.FieldCaption("Кредитор/руководитель кредитора (дат. падеж)")]
+        [Documents.Caption("Кредитор/руководитель кредитора (дат. падеж)")]
         protected App.Adapters.XmlFieldElement DativeName;
 
         [App.Reporting2.FormField(0L, "Адрес", "________________")]
-        [Documents.FieldCaption("Адрес")]
+        [Documents.Caption("Адрес")]
         protected App.Adapters.XmlFieldElement Address;
 
         [App.Reporting2.FormField(0L, "Список_требований_кредитора", "________________")]
-        [Documents.FieldCaption("Список требований кредитора")]
+        [Documents.Caption("Список требований кредитора")]
         protected App.Adapters.XmlFieldElement ClaimsList;
 
         [SpecialName]

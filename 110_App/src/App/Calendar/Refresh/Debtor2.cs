@@ -5,106 +5,106 @@ using System.Runtime.InteropServices;
 
 namespace App.Calendar.Refresh
 {
-    [Documents.FieldCaption("Дебитор", "Дебитор")]
+    [Documents.Caption("Дебитор", "Дебитор")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class Debtor2 : Addresses.BaseForm
     {
         [App.Reporting2.FormField(0L, "Имя", "________________")]
-        [Documents.FieldCaption("Имя")]
+        [Documents.Caption("Имя")]
         protected App.Adapters.XmlFieldElement Name8;
 
         [App.Reporting2.FormField(0L, "Имя_род", "________________")]
-        [Documents.FieldCaption("Имя (р. п.)")]
+        [Documents.Caption("Имя (р. п.)")]
         protected App.Adapters.XmlFieldElement NameGenitive;
 
         [App.Reporting2.FormField(0L, "Имя_твор", "________________")]
-        [Documents.FieldCaption("Имя (тв. п.)")]
+        [Documents.Caption("Имя (тв. п.)")]
         protected App.Adapters.XmlFieldElement NameInstrumental;
 
         [App.Reporting2.FormField(0L, "Имя_вин", "________________")]
-        [Documents.FieldCaption("Имя (в. п.)")]
+        [Documents.Caption("Имя (в. п.)")]
         protected App.Adapters.XmlFieldElement NameAccusative;
 
         [App.Reporting2.FormField(0L, "Имя_дат", "________________")]
-        [Documents.FieldCaption("Имя (дат. п.)")]
+        [Documents.Caption("Имя (дат. п.)")]
         protected App.Adapters.XmlFieldElement NameDative;
 
         [App.Reporting2.FormField(0L, "ИНН", "________________")]
-        [Documents.FieldCaption("ИНН")]
+        [Documents.Caption("ИНН")]
         protected App.Adapters.XmlFieldElement Inn;
 
         [App.Reporting2.FormField(0L, "ОГРН", "________________")]
-        [Documents.FieldCaption("ОГРН")]
+        [Documents.Caption("ОГРН")]
         protected App.Adapters.XmlFieldElement Ogrn;
 
         [App.Reporting2.FormField(0L, "Адрес", "________________")]
-        [Documents.FieldCaption("Адрес")]
+        [Documents.Caption("Адрес")]
         protected App.Adapters.XmlFieldElement Address;
 
         [App.Reporting2.FormField(0L, "Задолженность", "")]
-        [Documents.FieldCaption("Задолженность")]
+        [Documents.Caption("Задолженность")]
         protected App.Adapters.XmlFieldElement Debt;
 
         [App.Reporting2.FormField(0L, "Задолженность_текущая", "")]
-        [Documents.FieldCaption("Задолженность текущая")]
+        [Documents.Caption("Задолженность текущая")]
         protected App.Adapters.XmlFieldElement CurrentDebt;
 
         protected DocumentKind document;
 
         [App.Reporting2.FormField(0L, "Дата_направления_претензии", "__.__.____ г.")]
-        [Documents.FieldCaption("Дата направления претензии")]
+        [Documents.Caption("Дата направления претензии")]
         protected App.Adapters.XmlFieldElement ClaimDate;
 
         [App.Reporting2.FormField(0L, "Дата_судебного_иска", "__.__.____ г.")]
-        [Documents.FieldCaption("Дата судебного иска")]
+        [Documents.Caption("Дата судебного иска")]
         protected App.Adapters.XmlFieldElement LawsuitDate;
 
         [App.Reporting2.FormField(0L, "Серия_номер_исполнительного_листа", "________________________")]
-        [Documents.FieldCaption("Серия и номер исполнительного листа")]
+        [Documents.Caption("Серия и номер исполнительного листа")]
         protected App.Adapters.XmlFieldElement EnforcementSheetSeries;
 
         [App.Reporting2.FormField(0L, "Дата_исполнительного_листа", "__.__.____ г.")]
-        [Documents.FieldCaption("Дата исполнительного листа")]
+        [Documents.Caption("Дата исполнительного листа")]
         protected App.Adapters.XmlFieldElement EnforcementSheetDate;
 
         [App.Reporting2.FormField(0L, "Номер_дела_о_банкротств", "____________")]
-        [Documents.FieldCaption("Номер дела о банкротстве")]
+        [Documents.Caption("Номер дела о банкротстве")]
         protected App.Adapters.XmlFieldElement BankruptcyCaseNumber;
 
         [App.Reporting2.FormField(0L, "Номер_дела_о_взыскании", "____________")]
-        [Documents.FieldCaption("Номер дела о взыскании")]
+        [Documents.Caption("Номер дела о взыскании")]
         protected App.Adapters.XmlFieldElement RecoveryCaseNumber;
 
         [App.Reporting2.FormField(0L, "Суд_дела_о_взыскании", "________________________")]
-        [Documents.FieldCaption("Суд дела о взыскании")]
+        [Documents.Caption("Суд дела о взыскании")]
         protected App.Adapters.XmlFieldElement RecoveryCourt;
 
         [App.Reporting2.FormField(0L, "Суд_дела_о_взыскании_твор", "________________________")]
-        [Documents.FieldCaption("Суд дела о взыскании (тв. п.)")]
+        [Documents.Caption("Суд дела о взыскании (тв. п.)")]
         protected App.Adapters.XmlFieldElement RecoveryCourtInstrumental;
 
         [App.Reporting2.FormField(0L, "Суд_дела_о_взыскании_род", "________________________")]
-        [Documents.FieldCaption("Суд дела о взыскании (р. п.)")]
+        [Documents.Caption("Суд дела о взыскании (р. п.)")]
         protected App.Adapters.XmlFieldElement RecoveryCourtGenitive;
 
         [App.Reporting2.FormField(0L, "ФИО_судебного_пристава-исполнителя", "________________________")]
-        [Documents.FieldCaption("ФИО судебного пристава-исполнителя")]
+        [Documents.Caption("ФИО судебного пристава-исполнителя")]
         protected App.Adapters.XmlFieldElement BailiffName;
 
         [App.Reporting2.FormField(0L, "ФИО_судебного_пристава-исполнителя_род", "________________________")]
-        [Documents.FieldCaption("ФИО судебного пристава-исполнителя (р. п.)")]
+        [Documents.Caption("ФИО судебного пристава-исполнителя (р. п.)")]
         protected App.Adapters.XmlFieldElement BailiffGenitive;
 
         [App.Reporting2.FormField(0L, "ФИО_судебного_пристава-исполнителя_дат", "________________________")]
-        [Documents.FieldCaption("ФИО судебного пристава-исполнителя (д. п.)")]
+        [Documents.Caption("ФИО судебного пристава-исполнителя (д. п.)")]
         protected App.Adapters.XmlFieldElement BailiffDative;
 
         [App.Reporting2.FormField(0L, "Номер_исполнительного_производства", "________________________")]
-        [Documents.FieldCaption("Номер исполнительного производства")]
+        [Documents.Caption("Номер исполнительного производства")]
         protected App.Adapters.XmlFieldElement EnforcementProceedingNumber;
 
         [App.Reporting2.FormField(0L, "Дата_исполнительного_производства", "__.__.____ г.")]
-        [Documents.FieldCaption("Дата исполнительного производства")]
+        [Documents.Caption("Дата исполнительного производства")]
         protected App.Adapters.XmlFieldElement EnforcementProceedingDate;
 
         [SpecialName]

@@ -5,32 +5,32 @@ using System.Runtime.InteropServices;
 
 namespace App.Calendar.Refresh
 {
-    [Documents.FieldCaption("Документ", "Документ")]
+    [Documents.Caption("Документ", "Документ")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class DocumentKind : Addresses.BaseForm
     {
         [App.Reporting2.FormField(0L, "Тип_документа", "________________________")]
-        [Documents.FieldCaption("Тип документа")]
+        [Documents.Caption("Тип документа")]
         protected App.Adapters.XmlFieldElement DocumentType;
 
         [App.Reporting2.FormField(0L, "Тип_документа_род", "________________________")]
-        [Documents.FieldCaption("Тип документа (р. п.)")]
+        [Documents.Caption("Тип документа (р. п.)")]
         protected App.Adapters.XmlFieldElement TypeGenitive;
 
         [App.Reporting2.FormField(0L, "Тип_документа_твор", "________________________")]
-        [Documents.FieldCaption("Тип документа (тв. п.)")]
+        [Documents.Caption("Тип документа (тв. п.)")]
         protected App.Adapters.XmlFieldElement TypeInstrumental;
 
         [App.Reporting2.FormField(0L, "Тип_документа_дат", "________________________")]
-        [Documents.FieldCaption("Тип документа (дат. п.)")]
+        [Documents.Caption("Тип документа (дат. п.)")]
         protected App.Adapters.XmlFieldElement TypeDative;
 
         [App.Reporting2.FormField(0L, "Номер_документа", "____________")]
-        [Documents.FieldCaption("Номер документа")]
+        [Documents.Caption("Номер документа")]
         protected App.Adapters.XmlFieldElement DocumentNumber;
 
         [App.Reporting2.FormField(0L, "Дата_документа", "__.__.____ г.")]
-        [Documents.FieldCaption("Дата документа")]
+        [Documents.Caption("Дата документа")]
         protected App.Adapters.XmlFieldElement DocumentDate;
 
         public DocumentKind()

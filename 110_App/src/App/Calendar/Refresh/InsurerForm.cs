@@ -9,11 +9,11 @@ namespace App.Calendar.Refresh
     public abstract class InsurerForm : Addresses.BaseForm
     {
         [App.Appointments.Element("Страховщик", "________")]
-        [Documents.FieldCaption("Страховщик")]
+        [Documents.Caption("Страховщик")]
         protected App.Adapters.XmlFieldElement Insurer;
 
         [App.Appointments.Element("Реквизиты", "________")]
-        [Documents.FieldCaption("Реквизиты")]
+        [Documents.Caption("Реквизиты")]
         protected App.Adapters.XmlFieldElement Requisites;
 
         public InsurerForm(string name, App.Appointments.ToggleState state, string title)

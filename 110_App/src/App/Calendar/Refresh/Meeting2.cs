@@ -9,103 +9,103 @@ using System.Runtime.InteropServices;
 namespace App.Calendar.Refresh
 {
     // Собрание
-    [Documents.FieldCaption("Собрание", "Собрание")]
+    [Documents.Caption("Собрание", "Собрание")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class Meeting2 : Addresses.BaseForm
     {
         [App.Reporting2.FormField(481L, "Дата", "«__» _____ 20__ г.")]
-        [Documents.FieldCaption("Дата собрания")]
+        [Documents.Caption("Дата собрания")]
         protected App.Adapters.XmlFieldElement MeetingDate;
 
         [App.Reporting2.FormField(459L, "Адрес", "________________________")]
-        [Documents.FieldCaption("Адрес собрания")]
+        [Documents.Caption("Адрес собрания")]
         protected App.Adapters.XmlFieldElement MeetingAddress;
 
         [App.Reporting2.FormField(385L, "Время_начала", "«__» _____ 20__ г.")]
-        [Documents.FieldCaption("Время начала собрания")]
+        [Documents.Caption("Время начала собрания")]
         protected App.Adapters.XmlFieldElement MeetingStartTime;
 
-        [Documents.FieldCaption("Sep30", "Sep30", Documents.CaptionKind.Separator)]
+        [Documents.Caption("Sep30", "Sep30", Documents.CaptionKind.Separator)]
         private object separator30;
 
         [App.Reporting2.FormField(514L, "Ознакомление.Дата", "«__» _____ 20__ г.")]
-        [Documents.FieldCaption("Дата ознакомления с материалами")]
+        [Documents.Caption("Дата ознакомления с материалами")]
         protected App.Adapters.XmlFieldElement ReviewDate;
 
         [App.Reporting2.FormField(399L, "Ознакомление.Время_начала", "«__» _____ 20__ г.")]
-        [Documents.FieldCaption("Время начала ознакомления с материалами")]
+        [Documents.Caption("Время начала ознакомления с материалами")]
         protected App.Adapters.XmlFieldElement ReviewStartTime;
 
         [App.Reporting2.FormField(400L, "Ознакомление.Время_окончания", "«__» _____ 20__ г.")]
-        [Documents.FieldCaption("Время окончания ознакомления с материалами")]
+        [Documents.Caption("Время окончания ознакомления с материалами")]
         protected App.Adapters.XmlFieldElement ReviewEndTime;
 
         [App.Reporting2.FormField(421L, "Ознакомление.Адрес", "________________")]
-        [Documents.FieldCaption("Адрес ознакомления с материалам")]
+        [Documents.Caption("Адрес ознакомления с материалам")]
         protected App.Adapters.XmlFieldElement ReviewAddress;
 
-        [Documents.FieldCaption("Sep31", "Sep31", Documents.CaptionKind.Separator)]
+        [Documents.Caption("Sep31", "Sep31", Documents.CaptionKind.Separator)]
         private object separator31;
 
         [App.Reporting2.FormField(515L, "Регистрация.Дата", "________________")]
-        [Documents.FieldCaption("Дата регистрации")]
+        [Documents.Caption("Дата регистрации")]
         protected App.Adapters.XmlFieldElement RegistrationDate;
 
         [App.Reporting2.FormField(387L, "Регистрация.Время_начала", "________________")]
-        [Documents.FieldCaption("Время начала регистрации")]
+        [Documents.Caption("Время начала регистрации")]
         protected App.Adapters.XmlFieldElement RegistrationStartTime;
 
         [App.Reporting2.FormField(386L, "Регистрация.Время_окончания", "________________")]
-        [Documents.FieldCaption("Время окончания регистрации")]
+        [Documents.Caption("Время окончания регистрации")]
         protected App.Adapters.XmlFieldElement RegistrationEndTime;
 
-        [Documents.FieldCaption("Sep32", "Sep32", Documents.CaptionKind.Separator)]
+        [Documents.Caption("Sep32", "Sep32", Documents.CaptionKind.Separator)]
         private object separator32;
 
         [App.Reporting2.FormField(570L, "Повестка", "________________________")]
-        [Documents.FieldCaption("Повестка дня")]
+        [Documents.Caption("Повестка дня")]
         protected App.Adapters.XmlFieldElement AgendaText;
 
         protected App.Calendar.Refresh.AgendaItem2 agendaItem;
 
         protected App.Calendar.Refresh.Participant participant;
 
-        [Documents.FieldCaption("Sep33", "Sep33", Documents.CaptionKind.Separator)]
+        [Documents.Caption("Sep33", "Sep33", Documents.CaptionKind.Separator)]
         private object separator33;
 
         [App.Reporting2.FormField(617L, "Дата_собрания_продление_РИ", "________________________")]
-        [Documents.FieldCaption("Дата собрания с вопросом о продлении РИ")]
+        [Documents.Caption("Дата собрания с вопросом о продлении РИ")]
         protected App.Adapters.XmlFieldElement ExtensionVoteDate;
 
-        [Documents.FieldCaption("Sep34", "Sep34", Documents.CaptionKind.Separator)]
+        [Documents.Caption("Sep34", "Sep34", Documents.CaptionKind.Separator)]
         private object separator34;
 
         [App.Reporting2.FormField(695L, "Дата_СК_с_избранием_КК", "________________________")]
-        [Documents.FieldCaption("Дата собрания кредиторов с избранием комитета кредиторов")]
+        [Documents.Caption("Дата собрания кредиторов с избранием комитета кредиторов")]
         protected App.Adapters.XmlFieldElement CommitteeElectionDate;
 
         [App.Reporting2.FormField(740L, "Дата_последнего_собрания", "________________________")]
-        [Documents.FieldCaption("Дата последнего собрания")]
+        [Documents.Caption("Дата последнего собрания")]
         protected App.Adapters.XmlFieldElement LastMeetingDate;
 
         [App.Reporting2.FormField(683L, "Дата_первого_собрания", "________________________")]
-        [Documents.FieldCaption("Дата первого собрания")]
+        [Documents.Caption("Дата первого собрания")]
         protected App.Adapters.XmlFieldElement FirstMeetingDate;
 
         [App.Reporting2.FormField(714L, "Ознакомление_с_принятыми_решениями.Дата", "________________________")]
-        [Documents.FieldCaption("Дата ознакомления с принятыми решениями")]
+        [Documents.Caption("Дата ознакомления с принятыми решениями")]
         protected App.Adapters.XmlFieldElement DecisionsReviewDate;
 
         [App.Reporting2.FormField(715L, "Ознакомление_с_принятыми_решениями.Время_начала", "________________________")]
-        [Documents.FieldCaption("Время начала ознакомления с принятыми решениями")]
+        [Documents.Caption("Время начала ознакомления с принятыми решениями")]
         protected App.Adapters.XmlFieldElement DecisionsReviewStartTime;
 
         [App.Reporting2.FormField(716L, "Ознакомление_с_принятыми_решениями.Время_окончания", "________________________")]
-        [Documents.FieldCaption("Время окончания ознакомления с принятыми решениями")]
+        [Documents.Caption("Время окончания ознакомления с принятыми решениями")]
         protected App.Adapters.XmlFieldElement DecisionsReviewEndTime;
 
         [App.Reporting2.FormField(717L, "Ознакомление_с_принятыми_решениями.Адрес", "________________________")]
-        [Documents.FieldCaption("Адрес ознакомления с принятыми решениями")]
+        [Documents.Caption("Адрес ознакомления с принятыми решениями")]
         protected App.Adapters.XmlFieldElement DecisionsReviewAddress;
 
         [SpecialName]

@@ -12,28 +12,28 @@ using System.Runtime.InteropServices;
 namespace App.Calendar.Refresh
 {
     // Общий документ
-    [Documents.FieldCaption("Документ", "Документ")]
+    [Documents.Caption("Документ", "Документ")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class OutgoingDocument : Addresses.BaseForm
     {
         [App.Reporting2.FormField(548L, "Номер", "____")]
-        [Documents.FieldCaption("Исходящий номер")]
+        [Documents.Caption("Исходящий номер")]
         public App.Adapters.XmlFieldElement Number;
 
         [App.Reporting2.FormField(161L, "Дата", "«__» _____ 20__ г.")]
-        [Documents.FieldCaption("Дата создания")]
+        [Documents.Caption("Дата создания")]
         public App.Adapters.XmlFieldElement CreationDate;
 
         [App.Reporting2.FormField(640L, "Дата_сокр.", "«__» _____ 20__ г.")]
-        [Documents.FieldCaption("Дата создания (сокр.)")]
+        [Documents.Caption("Дата создания (сокр.)")]
         public App.Adapters.XmlFieldElement ShortCreationDate;
 
         [App.Reporting2.FormField(0L, "Логотип", "")]
-        [Documents.FieldCaption("Логотип")]
+        [Documents.Caption("Логотип")]
         public App.Adapters.XmlFieldElement Logo;
 
         [App.Reporting2.FormField(551L, "Шапка", "")]
-        [Documents.FieldCaption("Заголовок документа")]
+        [Documents.Caption("Заголовок документа")]
         public App.Adapters.XmlFieldElement Header;
 
         protected override void ApplyValue(object value)
@@ -79,15 +79,15 @@ namespace App.Calendar.Refresh
 
         protected OutgoingDocument.DocumentHeader header;
 
-        [Documents.FieldCaption("Шапка документа", "Шапка_документа")]
+        [Documents.Caption("Шапка документа", "Шапка_документа")]
         public class DocumentHeader : Addresses.BaseForm
         {
             [App.Reporting2.FormField(785L, "Стандартная", "")]
-            [Documents.FieldCaption("Стандартная")]
+            [Documents.Caption("Стандартная")]
             public App.Adapters.XmlFieldElement Standard;
 
             [App.Reporting2.FormField(741L, "Получатели", "________________")]
-            [Documents.FieldCaption("С получателями")]
+            [Documents.Caption("С получателями")]
             protected App.Adapters.XmlFieldElement RecipientsHeader;
 
             public DocumentHeader()

@@ -5,43 +5,43 @@ using System.Runtime.InteropServices;
 
 namespace App.Calendar.Refresh
 {
-    [Documents.FieldCaption("Участник", "Участник")]
+    [Documents.Caption("Участник", "Участник")]
     [ClassInterface(ClassInterfaceType.AutoDispatch), ComVisible(true)]
     public class Participant : Addresses.BaseForm
     {
         [App.Reporting2.FormField(509L, "ФИО", "________________")]
-        [Documents.FieldCaption("Наименование/ФИО")]
+        [Documents.Caption("Наименование/ФИО")]
         protected App.Adapters.XmlFieldElement FullName;
 
-        [Documents.FieldCaption("Sep32", "Sep32", Documents.CaptionKind.Separator)]
+        [Documents.Caption("Sep32", "Sep32", Documents.CaptionKind.Separator)]
         private object separator32;
 
         [App.Reporting2.FormField(501L, "Представитель.ФИО", "________________")]
-        [Documents.FieldCaption("ФИО Представителя")]
+        [Documents.Caption("ФИО Представителя")]
         protected App.Adapters.XmlFieldElement RepresentativeName;
 
         [App.Reporting2.FormField(502L, "Представитель.Адрес", "________________________")]
-        [Documents.FieldCaption("Адрес представителя")]
+        [Documents.Caption("Адрес представителя")]
         protected App.Adapters.XmlFieldElement RepresentativeAddress;
 
         [App.Reporting2.FormField(503L, "Представитель.Статус", "________________")]
-        [Documents.FieldCaption("Статус представителя")]
+        [Documents.Caption("Статус представителя")]
         protected App.Adapters.XmlFieldElement RepresentativeStatus;
 
         [App.Reporting2.FormField(504L, "Представитель.Паспорт", "________________")]
-        [Documents.FieldCaption("Паспортные данные представителя")]
+        [Documents.Caption("Паспортные данные представителя")]
         protected App.Adapters.XmlFieldElement RepresentativePassport;
 
         [App.Reporting2.FormField(505L, "Представитель.Документ", "________________")]
-        [Documents.FieldCaption("Документ предоставляющий полномочия представителя")]
+        [Documents.Caption("Документ предоставляющий полномочия представителя")]
         protected App.Adapters.XmlFieldElement RepresentativeDocument;
 
         [App.Reporting2.FormField(506L, "Число_голосов", "________________")]
-        [Documents.FieldCaption("Число голосов")]
+        [Documents.Caption("Число голосов")]
         protected App.Adapters.XmlFieldElement VoteCount;
 
         [App.Reporting2.FormField(507L, "Процент_голосов", "________________")]
-        [Documents.FieldCaption("Процент голосов")]
+        [Documents.Caption("Процент голосов")]
         protected App.Adapters.XmlFieldElement VotePercent;
 
         public Participant()

@@ -9,15 +9,15 @@ namespace App.Calendar.Refresh
     public abstract class PartyBase : Addresses.BaseForm
     {
         [App.Reporting2.FormField(0L, "Имя", "________________")]
-        [Documents.FieldCaption("Имя")]
+        [Documents.Caption("Имя")]
         protected App.Adapters.XmlFieldElement PartyName;
 
         [App.Reporting2.FormField(0L, "Имя.Род", "________________")]
-        [Documents.FieldCaption("Имя (род. падеж)")]
+        [Documents.Caption("Имя (род. падеж)")]
         protected App.Adapters.XmlFieldElement GenitiveName;
 
         [App.Reporting2.FormField(0L, "Адрес", "________________")]
-        [Documents.FieldCaption("Адрес")]
+        [Documents.Caption("Адрес")]
         protected App.Adapters.XmlFieldElement Address;
 
         public PartyBase(string name, App.Appointments.ToggleState state, string title)
