@@ -5,7 +5,7 @@ using System.Data;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
-using GartaroCore;
+using AmaCore;
 using App.Reports;
 using App.Resources;
 using App.Views3;

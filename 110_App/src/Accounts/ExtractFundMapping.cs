@@ -1,4 +1,4 @@
-using GartaroCore;
+using AmaCore;
 using App.Resources;
 using CreditorRegistry;
 using Newtonsoft.Json;

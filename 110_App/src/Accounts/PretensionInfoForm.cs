@@ -6,7 +6,7 @@ using Newtonsoft.Json;
 using GARTARO.Domain.DebtorDebt;
 using App.Grid;
 using App.Resources;
-using GartaroCore;
+using AmaCore;
 using AppointmentSync;
 using DataSync;
 using Dialogs2;

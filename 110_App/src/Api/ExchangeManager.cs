@@ -1437,7 +1437,7 @@ namespace Api
 		/// </summary>
 		private void ImportContentFiles()
 		{
-			string tempFolder = AppConfig.GetInstance().DataRootFolder();
+			string tempFolder = AppConfig.GetInstance().DataRootFolder;
 			string sourcePath = this._settings.ContentSyncPath;
 			Log.DebugFormat(StringTable.LocalText446(), tempFolder);
 			Log.DebugFormat(StringTable.LocalText447(), sourcePath);

@@ -188,7 +188,7 @@ namespace Api
             ApplyConnectionSettings(transferSettings);
             // The log file in the data root is deleted at start; if the delete fails because
             // another process holds it, the run stops with an error but the exit code stays Ok.
-            if (IsLockError(AppConfig.Instance.DataRootFolder))
+            if (IsLockError(AppConfig.Instance().DataRootFolder))
             {
                 WriteErrorWithTime(StringTable.E());
                 return;
@@ -338,31 +338,31 @@ namespace Api
             // are ignored even if they are present.
             if (!string.IsNullOrEmpty(settings.InputFile))
             {
-                AppConfig.Instance.DatabasePath = settings.InputFile;
-                AppConfig.Instance.DbType = StringTable.H();
+                AppConfig.Instance().DatabasePath = settings.InputFile;
+                AppConfig.Instance().DbType = StringTable.H();
             }
             else if (IsDataExists(settings))
             {
                 // Only reached when IsDataExists is true, and ArgsValidation has then required
                 // every field including IsActive, so .Value does not throw.
-                AppConfig.Instance.DbServer = settings.Organisation;
+                AppConfig.Instance().DbServer = settings.Organisation;
                 // The port is passed as the AccessMode integer converted to text.
-                AppConfig.Instance.DbPort = settings.AccessMode.ToString();
-                AppConfig.Instance.DbName = settings.Department;
-                AppConfig.Instance.DbUser = settings.Region;
-                AppConfig.Instance.DbPassword = settings.Directory;
-                AppConfig.Instance.UseSsl = settings.IsActive.Value;
-                AppConfig.Instance.DbType = StringTable.h();
+                AppConfig.Instance().DbPort = settings.AccessMode.ToString();
+                AppConfig.Instance().DbName = settings.Department;
+                AppConfig.Instance().DbUser = settings.Region;
+                AppConfig.Instance().DbPassword = settings.Directory;
+                AppConfig.Instance().UseSsl = settings.IsActive.Value;
+                AppConfig.Instance().DbType = StringTable.h();
             }
             // DataRootFolder must be set before IsLockError, which looks for its log file there.
             if (!string.IsNullOrEmpty(settings.Procedure))
             {
-                AppConfig.Instance.DataRootFolder = settings.Procedure;
+                AppConfig.Instance().DataRootFolder = settings.Procedure;
             }
             // Empty or absent values leave the existing application setting unchanged.
             if (!string.IsNullOrEmpty(settings.Login))
             {
-                AppConfig.Instance.SupportPhone = settings.Login;
+                AppConfig.Instance().SupportPhone = settings.Login;
             }
         }
 
@@ -373,11 +373,11 @@ namespace Api
         {
             // DbType was set by ApplyConnectionSettings, or keeps its configured value if neither
             // branch ran.
-            if (AppConfig.Instance.DbType == StringTable.h())
+            if (AppConfig.Instance().DbType == StringTable.h())
             {
-                AppConfig.Instance.SignerFooterText = StringTable.I();
+                AppConfig.Instance().SignerFooterText = StringTable.I();
             }
-            else if (AppConfig.Instance.DbType == StringTable.H() && AppConfig.Instance.IsReplicaEnabled)
+            else if (AppConfig.Instance().DbType == StringTable.H() && AppConfig.Instance().IsReplicaEnabled)
             {
                 // The file database type is rejected when replication is enabled, before any
                 // connection attempt.

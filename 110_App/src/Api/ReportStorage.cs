@@ -26,7 +26,7 @@ namespace Api
         public static string GetBaseFolder()
         {
             // Created under DataRootFolder, so that folder must be set before any call.
-            var folder = Path.Combine(AppConfig.Instance.DataRootFolder, "Пакетыизвитринданных");
+            var folder = Path.Combine(AppConfig.Instance().DataRootFolder, "Пакетыизвитринданных");
             if (!Directory.Exists(folder))
             {
                 Directory.CreateDirectory(folder);

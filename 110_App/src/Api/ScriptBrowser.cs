@@ -129,7 +129,7 @@ namespace Api
 
     void SetUserAgent()
     {
-      var b = StringTable.BrowserName() + AppConfig.Instance.FullVersion + StringTable.AddUserAgent();
+      var b = StringTable.BrowserName() + AppConfig.Instance().FullVersion + StringTable.AddUserAgent();
       // The length passed is the character count of the string, which is also its byte count under
       // the ANSI marshalling declared above. For example, a 40-character agent string is passed as
       // 40.

@@ -1,5 +1,5 @@
 using GARTARO.ActionLog;
-using GartaroCore;
+using AmaCore;
 using App.Resources;
 using log4net;
 using System;

@@ -94,7 +94,7 @@ namespace Contacts
             client.Encoding = Encoding.UTF8;
             if (AppConfig.k().UseSystemProxy)
             {
-                client.Proxy = AppConfig.k().Proxy();
+                client.Proxy = AppConfig.k().Proxy;
             }
             return client;
         }

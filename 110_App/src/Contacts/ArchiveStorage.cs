@@ -102,7 +102,7 @@ namespace Contacts
         {
             // Fails before any query when the active folder leaves no room; for a 100-character
             // folder, 247 - 100 - 100 = 47 characters remain.
-            if (PATH_LENGTH_LIMIT - LIMIT_FOR_NAMES_TRIM - AppConfig.Current.ActiveFolder().Length < MINIMUM_LENGTH_APPEND)
+            if (PATH_LENGTH_LIMIT - LIMIT_FOR_NAMES_TRIM - AppConfig.Current().ActiveFolder().Length < MINIMUM_LENGTH_APPEND)
             {
                 throw new Exception(Constants.APP_NAME_TOO_BIG);
             }
@@ -112,7 +112,7 @@ namespace Contacts
         }
         public string BuildPathFromCodes(Guid archiveId, Guid externalGuid, IDbTransaction transaction = null)
         {
-            if (PATH_LENGTH_LIMIT - LIMIT_FOR_NAMES_TRIM - AppConfig.Current.ActiveFolder().Length < MINIMUM_LENGTH_APPEND)
+            if (PATH_LENGTH_LIMIT - LIMIT_FOR_NAMES_TRIM - AppConfig.Current().ActiveFolder().Length < MINIMUM_LENGTH_APPEND)
             {
                 throw new Exception(Constants.APP_NAME_TOO_BIG);
             }
@@ -125,7 +125,7 @@ namespace Contacts
         /// </summary>
         public string BuildTruncatedPath(string first, string second)
         {
-            int maxLength = PATH_LENGTH_LIMIT - LIMIT_FOR_NAMES_TRIM - AppConfig.Current.ActiveFolder().Length;
+            int maxLength = PATH_LENGTH_LIMIT - LIMIT_FOR_NAMES_TRIM - AppConfig.Current().ActiveFolder().Length;
             if (maxLength < MINIMUM_LENGTH_APPEND)
             {
                 throw new Exception(Constants.APP_NAME_TOO_BIG);
@@ -170,14 +170,14 @@ namespace Contacts
         {
             if (subCreate)
             {
-                return Path.Combine(AppConfig.Current.ActiveFolder(),
+                return Path.Combine(AppConfig.Current().ActiveFolder(),
                                 inOut,
                                 Constants.FOLDER_NAME_IN_ID_DIRECTORY,
                                 folderName);
             }
             else
             {
-                return Path.Combine(AppConfig.Current.ActiveFolder(),
+                return Path.Combine(AppConfig.Current().ActiveFolder(),
                                 inOut,
                                 folderName);
             }

@@ -1,4 +1,4 @@
-using GartaroCore;
+using AmaCore;
 using Api;
 using App.Resources;
 using OBVEVO.Analytics.Serialization;

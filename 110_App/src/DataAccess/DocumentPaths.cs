@@ -677,7 +677,7 @@ namespace DataAccess
 
         public static string GetConfiguredRootPath()
         {
-            string dirpath = AppConfig.Instance().DataRootFolder();
+            string dirpath = AppConfig.Instance().DataRootFolder;
 
             if (!System.IO.Path.IsPathRooted(dirpath))
             {

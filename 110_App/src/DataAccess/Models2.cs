@@ -28,7 +28,7 @@ namespace DataAccess
     public class Models2
     {
         private static log4net.ILog Log = log4net.LogManager.GetLogger(typeof(Models2));
-        private static PeriodCalendar Calendar = new PeriodCalendar(AppConfig.k().ActiveFolder);
+        private static PeriodCalendar Calendar = new PeriodCalendar(AppConfig.k().ActiveFolder());
         private static List<CreditorRegistry.e.eqz> LoadedNews = new List<CreditorRegistry.e.eqz>();
 
         public static event NewsUpdatedHandler NewsUpdated;

@@ -1,5 +1,5 @@
 using GARTARO.Domain;
-using GartaroCore;
+using AmaCore;
 using App.DocumentScanning;
 using App.Messages;
 using App.Reporting2;

@@ -1,7 +1,7 @@
 using System;
 using System.Runtime.InteropServices;
 using System.Windows;
-using GartaroCore;
+using AmaCore;
 
 namespace Dialogs2
 {

@@ -267,7 +267,7 @@ namespace Dialogs2
 			// Setting the text raises TextChanged, because the handler was attached during
 			// InitializeComponent. The Ok button's enabled state therefore already reflects the
 			// default date before the dialog is shown.
-			GetDateTextBox().Text = GartaroCore.CommonHelpers.FormatDate(strDefault, GartaroCore.CommonHelpers.DateMode.Short);
+			GetDateTextBox().Text = AmaCore.CommonHelpers.FormatDate(strDefault, AmaCore.CommonHelpers.DateMode.Short);
 		}
 		
 		/// <summary>
@@ -316,7 +316,7 @@ namespace Dialogs2
 				{
 					// This parses the same text that CheckText validated. The Ok button is enabled
 					// only when that check passes.
-					result = GartaroCore.CommonHelpers.ParseDate(form.GetDateTextBox().Text, GartaroCore.CommonHelpers.DateMode.Short);
+					result = AmaCore.CommonHelpers.ParseDate(form.GetDateTextBox().Text, AmaCore.CommonHelpers.DateMode.Short);
 				}
 			}
 			return result;

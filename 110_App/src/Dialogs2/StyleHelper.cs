@@ -7,7 +7,7 @@ using Microsoft.VisualBasic.CompilerServices;
 using Xceed.SmartUI.Controls.ExplorerTaskPane;
 using Xceed.SmartUI.Controls.StatusBar;
 using Xceed.SmartUI.Controls.ToolBar;
-using GartaroCore;
+using AmaCore;
 using App.Grid;
 using App.Resources;
 

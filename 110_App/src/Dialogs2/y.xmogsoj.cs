@@ -10,7 +10,7 @@ using Xceed.SmartUI;
 using Xceed.SmartUI.Controls.MenuBar;
 using Xceed.SmartUI.Controls.ToolBar;
 using Xceed.SmartUI.Painters;
-using GartaroCore;
+using AmaCore;
 using App.Quarters;
 using App.Resources;
 using MenuItem = Xceed.SmartUI.Controls.MenuBar.MenuItem;

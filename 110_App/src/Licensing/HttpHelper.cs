@@ -23,7 +23,7 @@ namespace Licensing
                 {
                     if (AppConfig.k().UseSystemProxy)
                     {
-                        wc.Proxy = AppConfig.k().Proxy();
+                        wc.Proxy = AppConfig.k().Proxy;
                     }
                 }
                 catch (Exception ex)
@@ -54,7 +54,7 @@ namespace Licensing
                 {
                     if (AppConfig.k().UseSystemProxy)
                     {
-                        wc.Proxy = AppConfig.k().Proxy();
+                        wc.Proxy = AppConfig.k().Proxy;
                     }
                 }
                 catch (Exception ex)
@@ -87,7 +87,7 @@ namespace Licensing
                 {
                     if (AppConfig.k().UseSystemProxy)
                     {
-                        wc.Proxy = AppConfig.k().Proxy();
+                        wc.Proxy = AppConfig.k().Proxy;
                     }
                 }
                 catch (Exception ex)

@@ -60,7 +60,7 @@ namespace Persistence
 		{
 			EfrsbClient client = new EfrsbClient();
 			client.Token = token;
-			EfrsbClient.BaseUrl = AppConfig.Current().EfrsbServiceUrl();
+			EfrsbClient.BaseUrl = AppConfig.Current().EfrsbServiceUrl;
 			int num = 0;
 			int num2 = 100;
 			FedresursMessageStore store = new FedresursMessageStore(_connection);

@@ -8,7 +8,7 @@ namespace Persistence
     using App.Data4;
     using App.Resources;
     using AppointmentSync;
-    using GartaroCore;
+    using AmaCore;
     using DataAccess;
 
     public static class StorageHelper

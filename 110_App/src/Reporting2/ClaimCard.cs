@@ -1,6 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
-using GartaroCore;
+using AmaCore;
 using DataAccess;
 using DataSync;
 using Reporting;

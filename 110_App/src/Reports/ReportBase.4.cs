@@ -17,7 +17,7 @@ using OBVEVO.Domain.ItemInfo;
 using OBVEVO.Domain.PersonalProperty;
 using OBVEVO.Domain.Procedures;
 
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using App.Formats2;
 using App.Resources;

@@ -1195,8 +1195,8 @@ namespace Reports2
             // Amounts are shown in thousands (value divided by 1000, thousands format) when the
             // joint-ownership flag and the matching config switch agree. For example, 1 250 000 is
             // shown as 1250.
-            if (RecordHelper.IsJointOwnershipInDb(procedureTypeId) && AppConfig.Current.UseHighContrast ||
-                !RecordHelper.IsJointOwnershipInDb(procedureTypeId) && AppConfig.Current.UseAntialiasing)
+            if (RecordHelper.IsJointOwnershipInDb(procedureTypeId) && AppConfig.Current().UseHighContrast ||
+                !RecordHelper.IsJointOwnershipInDb(procedureTypeId) && AppConfig.Current().UseAntialiasing)
             {
                 divider = 1000;
                 format = StringTable.ThousandsFormat();
@@ -1282,8 +1282,8 @@ namespace Reports2
             // Amounts are shown in thousands when the occupancy flag and the matching config
             // switch agree. This is the same rule as the database-backed overload, with the flag
             // taken from the context.
-            if (context.IsRestrictedOccupancy && AppConfig.Current.UseHighContrast ||
-                !context.IsRestrictedOccupancy && AppConfig.Current.UseAntialiasing)
+            if (context.IsRestrictedOccupancy && AppConfig.Current().UseHighContrast ||
+                !context.IsRestrictedOccupancy && AppConfig.Current().UseAntialiasing)
             {
                 divider = 1000;
                 format = StringTable.ThousandsFormat();
@@ -1366,8 +1366,8 @@ namespace Reports2
             Guid procedureTypeId = ProcedureService.LoadByIdentifier(procedureId).Procedures[0].ProcedureTypeId;
             // The thousands rule here must stay the same as in FormatAccountBalance, so that
             // turnover and balance for one account use the same unit.
-            if (RecordHelper.IsJointOwnershipInDb(procedureTypeId) && AppConfig.Current.UseHighContrast ||
-                !RecordHelper.IsJointOwnershipInDb(procedureTypeId) && AppConfig.Current.UseAntialiasing)
+            if (RecordHelper.IsJointOwnershipInDb(procedureTypeId) && AppConfig.Current().UseHighContrast ||
+                !RecordHelper.IsJointOwnershipInDb(procedureTypeId) && AppConfig.Current().UseAntialiasing)
             {
                 divider = 1000;
                 format = StringTable.ThousandsFormat();
@@ -1398,8 +1398,8 @@ namespace Reports2
 
             // The thousands rule here must stay the same as in the context overload of
             // FormatAccountBalance.
-            if (context.IsRestrictedOccupancy && AppConfig.Current.UseHighContrast ||
-                !context.IsRestrictedOccupancy && AppConfig.Current.UseAntialiasing)
+            if (context.IsRestrictedOccupancy && AppConfig.Current().UseHighContrast ||
+                !context.IsRestrictedOccupancy && AppConfig.Current().UseAntialiasing)
             {
                 divider = 1000;
                 format = StringTable.ThousandsFormat();

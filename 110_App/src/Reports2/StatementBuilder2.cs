@@ -1,4 +1,4 @@
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using App.Forms2;
 using App.Resources;

@@ -1,4 +1,4 @@
-using GartaroCore;
+using AmaCore;
 using App.Forms3;
 using App.Resources;
 using App.Search;

@@ -1,7 +1,7 @@
 using System;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
-using GartaroCore;
+using AmaCore;
 using App.GridRules;
 using App.Quarters;
 using App.Resources;

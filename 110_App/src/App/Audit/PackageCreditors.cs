@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Linq;
 using Accounts;
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using App.Data5;
 using App.DebtDialogs;

@@ -5,7 +5,7 @@ using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using Accounting;
-using GartaroCore;
+using AmaCore;
 using App.Audit;
 using App.Calendar2;
 using App.Contracts;

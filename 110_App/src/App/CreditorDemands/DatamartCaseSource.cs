@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Net;
 using System.Text;
-using GartaroCore;
+using AmaCore;
 using App.Calendar2;
 using App.Data4;
 using App.Resources;
@@ -28,7 +28,7 @@ namespace App.CreditorDemands
 
         public DatamartCaseSource(string login, string password, bool strictMatch)
         {
-            serviceUrl = AppConfig.Instance.DatamartServiceUrl;
+            serviceUrl = AppConfig.Instance().DatamartServiceUrl;
             this.login = login;
             this.password = password;
             this.strictMatch = strictMatch;

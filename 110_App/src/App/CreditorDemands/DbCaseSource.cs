@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using GartaroCore;
+using AmaCore;
 using App.Resources;
 using CreditorRegistry;
 using DataAccess;

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Net;
 using System.Text;
-using GartaroCore;
+using AmaCore;
 using App.Clients;
 using App.Data4;
 using App.Resources;
@@ -27,7 +27,7 @@ namespace App.CreditorDemands
             client = new EfrsbClient();
             // BaseUrl is static, so constructing any instance changes the service URL for every
             // client.
-            EfrsbClient.BaseUrl = AppConfig.Instance.EfrsbServiceUrl;
+            EfrsbClient.BaseUrl = AppConfig.Instance().EfrsbServiceUrl;
             client.Token = token;
         }
 

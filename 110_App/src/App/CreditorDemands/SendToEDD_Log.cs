@@ -4,7 +4,7 @@ using System.IO;
 using System.Text;
 
 using log4net;
-using GartaroCore;
+using AmaCore;
 using App.Calendar2;
 using App.Data4;
 using App.Efrsb.CreditorReport;
@@ -27,7 +27,7 @@ namespace App.CreditorDemands
 
     public SubLevelService(Guid templateId, string complimentNum, string address, string subHouseNum, bool fourteenSubLevels)
     {
-      this.client = new gartaro.datamart.Client(AppConfig.Instance.ServiceUrl);
+      this.client = new gartaro.datamart.Client(AppConfig.Instance().ServiceUrl);
       this.authStore = new AuthStore(DbConnectionManager.Connection);
       this.sub_house_num = subHouseNum;
       this.comliment_num = complimentNum;

@@ -46,7 +46,7 @@ namespace App.Data4
                     throw new ArgumentException(StringTable.UnknownConnectionType());
                 }
             }
-            else if (Operators.CompareString(AppConfig.GetInstance().GetDbType(), StringTable.PostgreSqlDbType(), false) == 0)
+            else if (Operators.CompareString(AppConfig.GetInstance().DbType, StringTable.PostgreSqlDbType(), false) == 0)
             {
                 return ConnectionKind.Npgsql;
             }
@@ -124,9 +124,9 @@ namespace App.Data4
 
             // Reached when there is no connection, it is closed, or it was reset above; the
             // database type in AppConfig picks which kind is built.
-            if (Operators.CompareString(AppConfig.GetInstance().GetDbType(), StringTable.PostgreSqlDbType(), false) == 0)
+            if (Operators.CompareString(AppConfig.GetInstance().DbType, StringTable.PostgreSqlDbType(), false) == 0)
             {
-                return DbConnectionManager.ConnectNpgsql(AppConfig.GetInstance().GetDbServer(), AppConfig.GetInstance().GetDbPort(), AppConfig.GetInstance().GetDbName(), AppConfig.GetInstance().GetDbUser(), AppConfig.GetInstance().GetDbPassword(), AppConfig.GetInstance().GetUseSsl(), showError);
+                return DbConnectionManager.ConnectNpgsql(AppConfig.GetInstance().DbServer, AppConfig.GetInstance().DbPort, AppConfig.GetInstance().DbName, AppConfig.GetInstance().DbUser, AppConfig.GetInstance().DbPassword, AppConfig.GetInstance().UseSsl, showError);
             }
             else
             {
@@ -222,8 +222,8 @@ namespace App.Data4
 
                 // Replace with an empty search string throws, so the configured password is masked
                 // only when one is set.
-                if (!string.IsNullOrEmpty(AppConfig.GetInstance().GetDbPassword()))
-                    connStr = connStr.Replace(AppConfig.GetInstance().GetDbPassword(), StringTable.PasswordMask());
+                if (!string.IsNullOrEmpty(AppConfig.GetInstance().DbPassword))
+                    connStr = connStr.Replace(AppConfig.GetInstance().DbPassword, StringTable.PasswordMask());
                 connection.Open();
                 return true;
             }
@@ -255,14 +255,14 @@ namespace App.Data4
         public static IDbConnection CreateConfiguredConnection()
         {
             IDbConnection cn = null;
-            if (Operators.CompareString(AppConfig.GetInstance().GetDbType(), StringTable.PostgreSqlDbType(), false) == 0)
+            if (Operators.CompareString(AppConfig.GetInstance().DbType, StringTable.PostgreSqlDbType(), false) == 0)
             {
-                string host = AppConfig.GetInstance().GetDbServer();
-                string port = AppConfig.GetInstance().GetDbPort();
-                string database = AppConfig.GetInstance().GetDbName();
-                string user = AppConfig.GetInstance().GetDbUser();
-                string passwd = AppConfig.GetInstance().GetDbPassword();
-                bool ssl = AppConfig.GetInstance().GetUseSsl();
+                string host = AppConfig.GetInstance().DbServer;
+                string port = AppConfig.GetInstance().DbPort;
+                string database = AppConfig.GetInstance().DbName;
+                string user = AppConfig.GetInstance().DbUser;
+                string passwd = AppConfig.GetInstance().DbPassword;
+                bool ssl = AppConfig.GetInstance().UseSsl;
                 cn = DbConnectionManager.CreateNpgsqlConnection(host, port, database, user, passwd, ssl);
             }
             else

@@ -68,7 +68,7 @@ namespace App.Data4
         /// </summary>
         public static string GetDataFilePath()
         {
-            string text = Path.GetDirectoryName(AppConfig.k().DatabasePath()) + StringTable.aVi();
+            string text = Path.GetDirectoryName(AppConfig.k().DatabasePath) + StringTable.aVi();
             string result = Path.Combine(text, InfoStore.dataFileName);
             if (!Directory.Exists(text))
             {

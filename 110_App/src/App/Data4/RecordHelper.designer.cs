@@ -929,19 +929,19 @@ namespace App.Data4
         public static string LoadDatabaseVersion()
         {
             IDbConnection connection;
-            if (AppConfig.Instance().DbType() == StringTable.PostgresTypeName())
+            if (AppConfig.Instance().DbType == StringTable.PostgresTypeName())
             {
-                string server = AppConfig.Instance().DbServer();
-                string database = AppConfig.Instance().DbName();
-                string user = AppConfig.Instance().DbUser();
-                string password = AppConfig.Instance().DbPassword();
-                string port = AppConfig.Instance().DbPort();
-                bool useSsl = AppConfig.Instance().UseSsl();
+                string server = AppConfig.Instance().DbServer;
+                string database = AppConfig.Instance().DbName;
+                string user = AppConfig.Instance().DbUser;
+                string password = AppConfig.Instance().DbPassword;
+                string port = AppConfig.Instance().DbPort;
+                bool useSsl = AppConfig.Instance().UseSsl;
                 connection = DbConnectionManager.CreateNpgsqlConnection(server, database, port, user, password, useSsl);
             }
             else
             {
-                connection = DbConnectionManager.CreateOleDbConnection(AppConfig.Instance().DatabasePath());
+                connection = DbConnectionManager.CreateOleDbConnection(AppConfig.Instance().DatabasePath);
             }
 
             string version = string.Empty;

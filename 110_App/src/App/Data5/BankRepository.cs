@@ -8,12 +8,12 @@ namespace App.Data5
     using System.Threading.Tasks;
     using GARTARO.Data.CS.DebtorWorkers.Models;
     using Addresses;
-    using GartaroCore;
+    using AmaCore;
 
     public class BankRepository : AsyncLoader<string, Bank, BankViewModel>
     {
         private BankLookup refenceDao;
-        private RecordsClient bankProvider = new RecordsClient(AppConfig.Instance.SupportFax);
+        private RecordsClient bankProvider = new RecordsClient(AppConfig.Instance().SupportFax);
 
         public BankRepository(IDbConnection dbConnection)
         {

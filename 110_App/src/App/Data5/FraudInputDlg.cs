@@ -8,7 +8,7 @@ using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using log4net;
-using GartaroCore;
+using AmaCore;
 using Interop.Instruction;
 using App.Resources;
 

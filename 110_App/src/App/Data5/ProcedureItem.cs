@@ -1,6 +1,6 @@
 using System;
 using Newtonsoft.Json;
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using App.Resources;
 using CreditorRegistry;

@@ -144,7 +144,7 @@ namespace App.Data5 {
 			} else {
 				// The printed remainder is computed, not the raw balance; the null check only
 				// decides whether a value is shown at all.
-				builder.AppendFormat(global::App.Resources.StringTable.CachedString784(), global::GartaroCore.TextUtils.FormatDouble(CalculateRemainder(row)));
+				builder.AppendFormat(global::App.Resources.StringTable.CachedString784(), global::AmaCore.TextUtils.FormatDouble(CalculateRemainder(row)));
 			}
 
 			builder.Append(global::App.Resources.StringTable.cCd());
@@ -163,7 +163,7 @@ namespace App.Data5 {
 				string text = row.Description.Replace('.', ',');
 				double value;
 				if(double.TryParse(text, out value)) {
-					builder.AppendFormat(global::App.Resources.StringTable.CachedString784(), global::GartaroCore.TextUtils.FormatDouble(value));
+					builder.AppendFormat(global::App.Resources.StringTable.CachedString784(), global::AmaCore.TextUtils.FormatDouble(value));
 				} else {
 					builder.AppendFormat(global::App.Resources.StringTable.CachedString784(), text);
 				}
@@ -244,7 +244,7 @@ namespace App.Data5 {
 				string secondPart = debtor.Bd() ? string.Empty : debtor.I;
 				string thirdPart = debtor.Be() ? string.Empty : debtor.i;
 				string fourthPart = debtor.Bf() ? string.Empty : debtor.J;
-				string joined = global::GartaroCore.TextUtils.JoinWithSeparators(firstPart, secondPart, thirdPart, fourthPart);
+				string joined = global::AmaCore.TextUtils.JoinWithSeparators(firstPart, secondPart, thirdPart, fourthPart);
 				if(string.IsNullOrEmpty(joined)) {
 					builder.AppendFormat(global::App.Resources.StringTable.ca(), global::App.Resources.StringTable.cCW());
 				} else {

@@ -13,7 +13,7 @@ namespace App.DebtDialogs
     using GARTARO.Domain.DebtorDebt;
     using gartaro.datamart;
     using Accounts;
-    using GartaroCore;
+    using AmaCore;
     using App.Audit;
     using App.Browser;
     using App.Calendar2;

@@ -6,7 +6,7 @@ using App.Views;
 using App.Resources;
 using App.DocumentScanning;
 using Accounts;
-using GartaroCore;
+using AmaCore;
 using Api;
 using AppointmentSync;
 using CreditorRegistry;

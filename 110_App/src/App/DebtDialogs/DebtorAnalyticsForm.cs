@@ -213,7 +213,7 @@ namespace App.DebtDialogs
             {
                 // The argument is the request passed to RunWorkerAsync in SendAnalytics.
                 DebitorAnalyticsRequest request = (DebitorAnalyticsRequest) e.Argument;
-                AnalyticsClient client = new AnalyticsClient(AppConfig.GetInstance().ServiceUrl(), StringTable.DefaultText(), token, null);
+                AnalyticsClient client = new AnalyticsClient(AppConfig.GetInstance().ServiceUrl, StringTable.DefaultText(), token, null);
                 client.SubmitDebtAnalytics(request);
             }
             catch (Exception ex)
@@ -693,7 +693,7 @@ namespace App.DebtDialogs
             var result =  JsonConvert.SerializeObject(new SearchSettings()
                                                               {
                                                                   Token = token,
-                                                                  SearchUrl = string.Format(StringTable.SearchUrlFormat(), AppConfig.GetInstance().ServiceUrl()),
+                                                                  SearchUrl = string.Format(StringTable.SearchUrlFormat(), AppConfig.GetInstance().ServiceUrl),
                                                                   SupportIsActive = supportIsActive,
                                                                   SearchAvailable = !string.IsNullOrEmpty(token),
                                                                   Version = AppConfig.GetInstance().FullVersion

@@ -20,11 +20,11 @@ namespace App.DocumentScanning
         /// <param name="backupPath">Архив с дампом</param>
         public static void RunTool(string backupPath)
         {
-            string server = AppConfig.Instance().DbServer();
-            string port = AppConfig.Instance().DbPort();
-            string dbName = AppConfig.Instance().DbName();
-            string username = AppConfig.Instance().DbUser();
-            string password = AppConfig.Instance().DbPassword();
+            string server = AppConfig.Instance().DbServer;
+            string port = AppConfig.Instance().DbPort;
+            string dbName = AppConfig.Instance().DbName;
+            string username = AppConfig.Instance().DbUser;
+            string password = AppConfig.Instance().DbPassword;
             string pgToolsDir = AppConfig.Instance().DefaultTemplateFolder;
 
             ExternalToolRunner tools = new ExternalToolRunner();
@@ -50,11 +50,11 @@ namespace App.DocumentScanning
         /// <param name="dataPath">Архив с экспортом</param>
         public static void RunToolWithEnvironment(string dataPath)
         {
-            string server = AppConfig.Instance().DbServer();
-            string port = AppConfig.Instance().DbPort();
-            string dbName = AppConfig.Instance().DbName();
-            string username = AppConfig.Instance().DbUser();
-            string password = AppConfig.Instance().DbPassword();
+            string server = AppConfig.Instance().DbServer;
+            string port = AppConfig.Instance().DbPort;
+            string dbName = AppConfig.Instance().DbName;
+            string username = AppConfig.Instance().DbUser;
+            string password = AppConfig.Instance().DbPassword;
             string pgToolsDir = AppConfig.Instance().DefaultTemplateFolder;
             ExternalToolRunner tools = new ExternalToolRunner();
             tools.LogFileCreated += new EventHandler<MessageEventArgs>(OnLogFileCreated);

@@ -70,7 +70,7 @@ namespace App.Reporting2
 						MemoryStream memoryStream = new MemoryStream();
 						if (dataView.DocumentTable[0].task_result_type_id != CommonHelpers.GuidFromLong(447L))
 						{
-							string text = Path.Combine(AppConfig.Instance.BinaryFolder, dataView.DocumentTable[0].task_result_file);
+							string text = Path.Combine(AppConfig.Instance().BinaryFolder(), dataView.DocumentTable[0].task_result_file);
 							if (!File.Exists(text))
 							{
 								// The user is warned first, then the exception stops rendering.

@@ -5,7 +5,7 @@ using System.Linq;
 using System.Runtime.InteropServices;
 using System.Threading;
 using System.Windows.Forms;
-using GartaroCore;
+using AmaCore;
 using App.Core2;
 using App.Data5;
 using App.Resources;

@@ -5,7 +5,7 @@ using System.Drawing;
 using System.Linq;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using App.Data5;
 using App.Resources;

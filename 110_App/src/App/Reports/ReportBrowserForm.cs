@@ -7,7 +7,7 @@ using Bankruptcy.Core;
 using Newtonsoft.Json;
 using App.DocumentScanning;
 using CreditorRegistry;
-using GartaroCore;
+using AmaCore;
 using App.Core;
 using App.Resources;
 #pragma warning disable 1591

@@ -1,4 +1,4 @@
-using GartaroCore;
+using AmaCore;
 using App.Formats2;
 using Interop.Instruction;
 using System;

@@ -65,7 +65,7 @@ namespace App.Storage
                 if (!Directory.Exists(sourceFolder))
                     Directory.CreateDirectory(sourceFolder);
 
-                folderPath = AppConfig.Instance.TempFolder;
+                folderPath = AppConfig.Instance().TempFolder();
                 folderPath = Path.Combine(folderPath, StringTable.TempPreviewFolderName());
                 if (!Directory.Exists(folderPath))
                 {
@@ -255,7 +255,7 @@ namespace App.Storage
         /// </summary>
         public static long GetPreviewSize(Guid managerId, Guid debtorId, Guid procedureId)
         {
-            long freeSpace = GetFileSize(AppConfig.Instance.ActiveFolder);
+            long freeSpace = GetFileSize(AppConfig.Instance().ActiveFolder());
             string previewFolder = EnsurePreviewFolder(managerId, procedureId, debtorId);
             long usedSpace = 0;
 

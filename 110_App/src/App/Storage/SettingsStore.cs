@@ -3,7 +3,7 @@ using System.Collections;
 using System.IO;
 using System.Runtime.Serialization.Formatters;
 using System.Windows.Forms;
-using GartaroCore;
+using AmaCore;
 using App.Controls2;
 using App.Resources;
 

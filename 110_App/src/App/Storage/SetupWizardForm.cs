@@ -6,7 +6,7 @@ using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using System.Runtime.InteropServices;
-using GartaroCore;
+using AmaCore;
 using App.Core2;
 using App.Import;
 using App.Resources;

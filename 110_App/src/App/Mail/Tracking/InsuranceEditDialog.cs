@@ -1,6 +1,6 @@
 namespace App.Mail.Tracking;
 
-using GartaroCore;
+using AmaCore;
 using App.Dialogs2;
 using App.Resources;
 using GARTARO.Data.CS.Managers.Insurance.Controls;

@@ -70,7 +70,7 @@ namespace App.Mail.Tracking {
             if (DatabaseHelpers.IsPostgres(this.connection)) {
                 return false;
             }
-            if (AppConfig.Instance().IsReplicaEnabled()) {
+            if (AppConfig.Instance().IsReplicaEnabled) {
                 return true;
             }
             if (this.configurationStore.HasSwitchTable()) {

@@ -3,7 +3,7 @@ using System.Linq;
 using System.Globalization;
 using System.Windows.Controls;
 using GARTARO.Data.CS.DebtorWorkers.Properties;
-using GartaroCore;
+using AmaCore;
 
 namespace GARTARO.Data.CS.DebtorWorkers.Validation
 {

@@ -1,4 +1,4 @@
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using App.Mail.Tracking;
 using CreditorRegistry;

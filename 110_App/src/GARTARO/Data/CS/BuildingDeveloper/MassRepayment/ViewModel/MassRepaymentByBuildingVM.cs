@@ -70,7 +70,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.MassRepayment.ViewModel
         /// </summary>
         public string GetSelectedLabel()
         {
-            return GartaroCore.TextUtils.SelectPluralForm(GetSelectedIndex(), pluralForms);
+            return AmaCore.TextUtils.SelectPluralForm(GetSelectedIndex(), pluralForms);
         }
 
         /// <summary>

@@ -19,8 +19,8 @@ namespace GARTARO.Data.CS.BuildingDeveloper.MassRepayment.ViewModel
             SetRowCount(rowCount);
             // The labels are computed once at construction; later count changes do not update
             // them.
-            SetRowLabel(GartaroCore.TextUtils.SelectPluralForm(Controller(), labelForms));
-            SetCountLabel(GartaroCore.TextUtils.SelectPluralForm(GetClaimCount(), labelForms));
+            SetRowLabel(AmaCore.TextUtils.SelectPluralForm(Controller(), labelForms));
+            SetCountLabel(AmaCore.TextUtils.SelectPluralForm(GetClaimCount(), labelForms));
         }
 
         private readonly string[] labelForms = new string[] { App.Resources.StringTable.aGZ(), App.Resources.StringTable.Bze(), App.Resources.StringTable.EXz() };

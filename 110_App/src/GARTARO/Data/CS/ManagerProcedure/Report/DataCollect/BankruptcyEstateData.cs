@@ -6,7 +6,7 @@ using System.Linq;
 using System.Text;
 using log4net;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
-using GartaroCore;
+using AmaCore;
 using DataAccess;
 using CreditorRegistry;
 using AppointmentSync;

@@ -4,7 +4,7 @@ using System.Data;
 using System.Linq;
 using System.Text;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using App.Reporting;
 using CreditorRegistry;

@@ -7,7 +7,7 @@ using System;
 using CreditorRegistry;
 using System.Data;
 using System.Text.RegularExpressions;
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using AppointmentSync;
 using DataAccess;

@@ -6,7 +6,7 @@ using OBVEVO.Domain.PersonalProperty;
 using OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization;
 using OBVEVO.Domain.Declension;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
-using GartaroCore;
+using AmaCore;
 using DataAccess;
 using CreditorRegistry;
 using PersonalPropertyReports;

@@ -1,4 +1,4 @@
-using GartaroCore;
+using AmaCore;
 using App.CreditorDemands;
 using App.Data4;
 using App.Data5;

@@ -1,4 +1,4 @@
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using CreditorRegistry;

@@ -1,5 +1,5 @@
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using CreditorRegistry;
 using DataAccess;

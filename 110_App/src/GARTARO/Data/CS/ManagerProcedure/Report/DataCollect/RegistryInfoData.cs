@@ -1,6 +1,6 @@
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using GARTARO.Domain;
-using GartaroCore;
+using AmaCore;
 using App.Data4;
 using AppointmentSync;
 using CreditorRegistry;

@@ -1,6 +1,6 @@
 using App.Reporting;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
-using GartaroCore;
+using AmaCore;
 using CreditorRegistry;
 using Reporting;
 using System;

@@ -128,13 +128,13 @@ namespace App.Mail.Tracking
         {
             if (isJoint)
             {
-                if (GartaroCore.AppConfig.GetInstance().UseHighContrast)
+                if (AmaCore.AppConfig.GetInstance().UseHighContrast)
                 {
                     return App.Resources.StringTable.EnabledTitle();
                 }
                 return App.Resources.StringTable.DisabledTitle();
             }
-            if (GartaroCore.AppConfig.GetInstance().UseAntialiasing)
+            if (AmaCore.AppConfig.GetInstance().UseAntialiasing)
             {
                 return App.Resources.StringTable.EnabledTitle();
             }
@@ -145,9 +145,9 @@ namespace App.Mail.Tracking
         {
             if (isJoint)
             {
-                return GartaroCore.AppConfig.GetInstance().UseHighContrast;
+                return AmaCore.AppConfig.GetInstance().UseHighContrast;
             }
-            return GartaroCore.AppConfig.GetInstance().UseAntialiasing;
+            return AmaCore.AppConfig.GetInstance().UseAntialiasing;
         }
 
         /// <summary>
@@ -159,9 +159,9 @@ namespace App.Mail.Tracking
             if (App.Data4.RecordHelper.IsJointOwnershipInDb(
                 DataSync.ProcedureService.LoadByIdentifier(procedureId).Procedure[0].OwnershipId))
             {
-                return GartaroCore.AppConfig.GetInstance().UseHighContrast;
+                return AmaCore.AppConfig.GetInstance().UseHighContrast;
             }
-            return GartaroCore.AppConfig.GetInstance().UseAntialiasing;
+            return AmaCore.AppConfig.GetInstance().UseAntialiasing;
         }
     }
 }
