@@ -65,6 +65,7 @@ namespace Xceed.Grid
         {
             if (template == null) return;
             parentColumn = template.parentColumn;
+            InitFieldName = template.InitFieldName;
             CopyFrom(template);
         }
 
@@ -96,6 +97,7 @@ namespace Xceed.Grid
                 cell.CopyFrom(this);
             }
             cell.parentColumn = parentColumn;
+            cell.InitFieldName = InitFieldName;
             cell.parentRow = row;
             cell.CopyValueFrom(this);
             return cell;
@@ -104,6 +106,35 @@ namespace Xceed.Grid
         internal virtual void CopyValueFrom(Cell template) { }
 
         public Column ParentColumn => parentColumn;
+
+        /// <summary>Field name of the cell's column.</summary>
+        public string FieldName => parentColumn?.FieldName ?? InitFieldName;
+
+        public string AccessibleName { get; set; }
+
+        internal string InitFieldName;
+
+        /// <summary>Ties a cell added by code to the column of this field name.</summary>
+        public void Initialize(string fieldName)
+        {
+            InitFieldName = fieldName;
+        }
+
+        /// <summary>Height the cell's content needs, from its viewer or its text.</summary>
+        public int GetFittedHeight(AutoHeightMode mode)
+        {
+            ICellViewer viewer = CellViewer;
+            if (viewer != null) return viewer.GetFittedHeight(this, mode);
+            return TextRenderer.MeasureText(GetTextToPaint(), Font).Height + 4;
+        }
+
+        /// <summary>Width the cell's content needs, from its viewer or its text.</summary>
+        public int GetFittedWidth()
+        {
+            ICellViewer viewer = CellViewer;
+            if (viewer != null) return viewer.GetFittedWidth(this);
+            return TextRenderer.MeasureText(GetTextToPaint(), Font).Width + 6;
+        }
 
         public CellRow ParentRow => parentRow;
 

@@ -199,6 +199,11 @@ namespace Xceed.Grid.Collections
 
         public void Add(Column column) => Add(column, SortDirection.Ascending);
 
+        public void AddRange(Column[] columns)
+        {
+            foreach (Column column in columns) Add(column);
+        }
+
         public void Add(Column column, SortDirection direction)
         {
             if (!InnerList.Contains(column)) InnerList.Add(column);
@@ -245,6 +250,12 @@ namespace Xceed.Grid.Collections
         }
 
         public Cell this[Column column] => Find(column);
+
+        /// <summary>Adds a cell made by code to a row; Cell.Initialize ties it to its column.</summary>
+        public void Add(Cell cell)
+        {
+            if (cell != null && !InnerList.Contains(cell)) InnerList.Add(cell);
+        }
 
         internal Cell Find(Column column)
         {
@@ -311,5 +322,20 @@ namespace Xceed.Grid.Collections
             InnerList.Clear();
             grid.SelectionChanged();
         }
+    }
+}
+
+namespace Xceed.Grid
+{
+    /// <summary>The cells of a row (the type the row's Cells has).</summary>
+    public class CellCollection : Collections.CellList
+    {
+        internal CellCollection() { }
+    }
+
+    /// <summary>The data rows of a grid (the type the grid's DataRows has).</summary>
+    public class DataRowCollection : Collections.DataRowList
+    {
+        internal DataRowCollection(DetailGrid grid) : base(grid) { }
     }
 }

@@ -29,6 +29,32 @@ namespace Xceed.Grid
 
         public string FieldName { get; set; }
 
+        /// <summary>Sets the field name and type of a column added by code.</summary>
+        public void Initialize(string fieldName, Type dataType)
+        {
+            FieldName = fieldName;
+            DataType = dataType ?? typeof(object);
+        }
+
+        public event EventHandler WidthChanged;
+
+        public event EventHandler VisibleIndexChanged;
+
+        internal void RaiseVisibleIndexChanged() => VisibleIndexChanged?.Invoke(this, EventArgs.Empty);
+
+        /// <summary>Width that shows the title and every value of the column in full.</summary>
+        public int GetFittedWidth()
+        {
+            int width = System.Windows.Forms.TextRenderer.MeasureText(Title ?? "", Font).Width + 16;
+            if (parentGrid != null)
+                foreach (DataRow row in parentGrid.DataRows)
+                {
+                    Cell cell = row.Cells[this];
+                    if (cell != null) width = Math.Max(width, cell.GetFittedWidth());
+                }
+            return width;
+        }
+
         public string Title
         {
             get => title ?? FieldName;
@@ -49,6 +75,7 @@ namespace Xceed.Grid
                 width = Math.Max(Math.Max(MinWidth, 0), value);
                 if (MaxWidth > 0 && width > MaxWidth) width = MaxWidth;
                 parentGrid?.GridControl?.InvalidateLayout();
+                WidthChanged?.Invoke(this, EventArgs.Empty);
             }
         }
 

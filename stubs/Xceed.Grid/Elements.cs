@@ -31,7 +31,7 @@ namespace Xceed.Grid
         private bool visible = true;
 
         /// <summary>Where the element was last laid out, in the grid control's client coordinates.</summary>
-        internal Rectangle Bounds;
+        public Rectangle Bounds { get; internal set; }
 
         /// <summary>The element whose style this one inherits, or null for the grid control itself.</summary>
         internal virtual GridElement StyleParent => null;
@@ -101,10 +101,17 @@ namespace Xceed.Grid
                 if (visible == value) return;
                 visible = value;
                 GridControl?.InvalidateLayout();
+                VisibleChanged?.Invoke(this, EventArgs.Empty);
             }
         }
 
         public void ResetVisible() => Visible = true;
+
+        public void ResetBackColor() => BackColor = Color.Empty;
+
+        public void ResetForeColor() => ForeColor = Color.Empty;
+
+        public event EventHandler VisibleChanged;
 
         /// <summary>The element's own rectangle, starting at (0, 0).</summary>
         public Rectangle ClientRectangle => new Rectangle(0, 0, Bounds.Width, Bounds.Height);
@@ -228,6 +235,7 @@ namespace Xceed.Grid
             MouseUp = template.MouseUp;
             KeyDown = template.KeyDown;
             KeyPress = template.KeyPress;
+            VisibleChanged = template.VisibleChanged;
         }
 
         internal void ApplyStyle(VisualGridElementStyle style)
@@ -276,11 +284,31 @@ namespace Xceed.Grid
     }
 
     /// <summary>The strip at the left of the rows that marks the current row.</summary>
-    public class RowSelectorPane
+    public class RowSelectorPane : VisualGridElement
     {
-        public bool Visible { get; set; } = true;
+        internal GridControl Owner;
+
+        public override GridControl GridControl => Owner;
+
         public int Width { get; set; } = 17;
-        public Color BackColor { get; set; } = SystemColors.Control;
+
+        internal override Color DefaultBackColor => SystemColors.Control;
+    }
+
+    /// <summary>The small box at the left of one row, inside the row selector pane.</summary>
+    public class RowSelector : VisualGridElement
+    {
+        internal Row Row;
+
+        internal RowSelector(Row row) { Row = row; }
+
+        public override GridControl GridControl => Row.GridControl;
+
+        public bool AllowDrop { get; set; }
+
+        public Row ParentRow => Row;
+
+        internal override Color DefaultBackColor => SystemColors.Control;
     }
 
     /// <summary>The strip at the left of a group or a detail grid.</summary>

@@ -65,6 +65,7 @@ namespace Xceed.Grid
             FixedHeaderRows = new RowList(master);
             FixedFooterRows = new RowList(master);
             SelectedRows = new SelectedRowList(this);
+            RowSelectorPane = new RowSelectorPane { Owner = this };
             vScroll.Visible = false;
             hScroll.Visible = false;
             vScroll.Scroll += (s, e) => { scrollY = vScroll.Value; PositionEditor(); Invalidate(); };
@@ -80,7 +81,7 @@ namespace Xceed.Grid
 
         public ColumnList Columns => master.Columns;
 
-        public DataRowList DataRows => master.DataRows;
+        public DataRowCollection DataRows => master.DataRows;
 
         public RowList FixedHeaderRows { get; }
 
@@ -172,10 +173,13 @@ namespace Xceed.Grid
         public bool HideSelection { get; set; }
         public bool ShowFocusRectangle { get; set; } = true;
         public bool ShowTreeLines { get; set; }
+        public Color TreeLineColor { get; set; } = SystemColors.ControlDark;
+        public bool WordWrap { get; set; }
+        public string Title { get; set; }
         public bool SynchronizeDetailGrids { get; set; } = true;
         public StringTrimming Trimming { get; set; } = StringTrimming.EllipsisCharacter;
         public Xceed.UI.UIStyle UIStyle { get; set; } = Xceed.UI.UIStyle.System;
-        public RowSelectorPane RowSelectorPane { get; } = new RowSelectorPane();
+        public RowSelectorPane RowSelectorPane { get; }
         public SelectionMode SelectionMode { get; set; } = SelectionMode.MultiExtended;
 
         public BorderStyle BorderStyle
@@ -237,6 +241,8 @@ namespace Xceed.Grid
         public event EventHandler SelectedRowsChanged;
         public event EventHandler CurrentRowChanged;
         public event EventHandler CurrentCellChanged;
+        public event EventHandler CurrentColumnChanged;
+        public event EventHandler FirstVisibleColumnChanged;
         public event AddingDataRowEventHandler AddingDataRow;
         public event GroupAddedEventHandler GroupAdded;
         public event InitializingDetailGridEventHandler InitializingDetailGrid;
@@ -249,7 +255,7 @@ namespace Xceed.Grid
             return !e.Cancel;
         }
 
-        internal void RaiseGroupAdded(Group group) => GroupAdded?.Invoke(this, new GroupAddedEventArgs(group));
+        internal void RaiseGroupAdded(Group group, DataRow row) => GroupAdded?.Invoke(this, new GroupAddedEventArgs(group, row));
 
         internal void RaiseInitializingDetailGrid(DetailGrid grid) => InitializingDetailGrid?.Invoke(this, new InitializingDetailGridEventArgs(grid));
 
@@ -301,9 +307,11 @@ namespace Xceed.Grid
                     currentRow = value.ParentRow;
                     CurrentRowChanged?.Invoke(this, EventArgs.Empty);
                 }
+                Column oldColumn = currentCell?.ParentColumn;
                 currentCell = value;
                 Invalidate();
                 CurrentCellChanged?.Invoke(this, EventArgs.Empty);
+                if (oldColumn != value?.ParentColumn) CurrentColumnChanged?.Invoke(this, EventArgs.Empty);
             }
         }
 
@@ -588,7 +596,9 @@ namespace Xceed.Grid
 
         private void SetScrollX(int value)
         {
+            int old = scrollX;
             scrollX = Math.Max(0, Math.Min(value, MaxScrollX));
+            if (old != scrollX) FirstVisibleColumnChanged?.Invoke(this, EventArgs.Empty);
             if (hScroll.Visible && hScroll.Value != scrollX) hScroll.Value = Math.Min(scrollX, hScroll.Maximum);
             PositionEditor();
             Invalidate();
@@ -915,6 +925,11 @@ namespace Xceed.Grid
             base.OnMouseClick(e);
             Placed p = HitRow(e.Location);
             if (p == null) return;
+            if (RowSelectorPane.Visible && e.X < ContentArea.X + SelectorWidth)
+            {
+                p.Row.RowSelector.RaiseClick(e);
+                return;
+            }
             Cell cell = HitCell(p, e.Location);
             if (cell != null) cell.RaiseClick(Local(e, cell));
             p.Row.RaiseClick(Local(e, p.Row));

@@ -178,7 +178,7 @@ namespace Xceed.Grid
         {
             ownerGrid = this;
             Columns = new ColumnList(this);
-            DataRows = new DataRowList(this);
+            DataRows = new DataRowCollection(this);
             GroupTemplates = new GroupList(this);
             SortedColumns = new SortedColumnList(this);
             DetailGridTemplates = new DetailGridList();
@@ -192,7 +192,7 @@ namespace Xceed.Grid
 
         public ColumnList Columns { get; }
 
-        public DataRowList DataRows { get; }
+        public DataRowCollection DataRows { get; }
 
         public GroupList GroupTemplates { get; }
 
@@ -206,6 +206,18 @@ namespace Xceed.Grid
         public DataRow ParentDataRow { get; internal set; }
 
         public bool ReadOnly { get; set; }
+
+        public System.Drawing.Color SelectionBackColor { get; set; } = System.Drawing.SystemColors.Highlight;
+
+        public System.Drawing.Color SelectionForeColor { get; set; } = System.Drawing.SystemColors.HighlightText;
+
+        /// <summary>Space above and below the rows of a detail grid.</summary>
+        public GroupMargin TopMargin { get; set; } = new GroupMargin { Width = 0 };
+
+        public GroupMargin BottomMargin { get; set; } = new GroupMargin { Width = 0 };
+
+        /// <summary>Lays the rows out again and redraws them.</summary>
+        public void UpdateRectangles() => gridControl?.InvalidateLayout();
 
         /// <summary>The row every data row is made from; set its cells' handlers before binding.</summary>
         public DataRow DataRowTemplate
@@ -406,6 +418,7 @@ namespace Xceed.Grid
             index = Math.Max(0, Math.Min(index, displayOrder.Count));
             displayOrder.Insert(index, column);
             gridControl?.InvalidateLayout();
+            foreach (Column c in displayOrder) c.RaiseVisibleIndexChanged();
         }
 
         // ---- sorting and grouping ----
@@ -542,7 +555,7 @@ namespace Xceed.Grid
                 }
                 foreach (Row row in group.HeaderRows) row.Attach(this, group);
                 foreach (Row row in group.FooterRows) row.Attach(this, group);
-                gridControl?.RaiseGroupAdded(group);
+                gridControl?.RaiseGroupAdded(group, bucket.Value[0]);
             }
         }
 

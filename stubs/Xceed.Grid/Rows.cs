@@ -32,6 +32,9 @@ namespace Xceed.Grid
                 CanBeSelected = row.CanBeSelected;
                 CanBeCurrent = row.CanBeCurrent;
                 ShowTreeLine = row.ShowTreeLine;
+                AutoHeightMode = row.AutoHeightMode;
+                AllowCellNavigation = row.AllowCellNavigation;
+                if (row.rowSelector != null) RowSelector.CopyFrom(row.rowSelector);
             }
         }
 
@@ -56,6 +59,16 @@ namespace Xceed.Grid
         public bool CanBeCurrent { get; set; } = true;
 
         public bool ShowTreeLine { get; set; }
+
+        public AutoHeightMode AutoHeightMode { get; set; } = AutoHeightMode.None;
+
+        /// <summary>The row's box in the row selector pane; a click on it is raised on it.</summary>
+        public RowSelector RowSelector => rowSelector ?? (rowSelector = new RowSelector(this));
+
+        private RowSelector rowSelector;
+
+        /// <summary>Whether the arrow keys may move between the cells of this row.</summary>
+        public bool AllowCellNavigation { get; set; } = true;
 
         public bool IsSelected
         {
@@ -121,7 +134,7 @@ namespace Xceed.Grid
     /// <summary>A row made of one cell per column.</summary>
     public abstract class CellRow : Row
     {
-        private readonly CellList cells = new CellList();
+        private readonly CellCollection cells = new CellCollection();
 
         protected CellRow() { }
 
@@ -132,7 +145,6 @@ namespace Xceed.Grid
             base.CopyFrom(template);
             if (template is CellRow row)
             {
-                AutoHeightMode = row.AutoHeightMode;
                 cells.ClearItems();
                 foreach (Cell cell in row.cells)
                 {
@@ -142,10 +154,8 @@ namespace Xceed.Grid
             }
         }
 
-        public AutoHeightMode AutoHeightMode { get; set; } = AutoHeightMode.None;
-
         /// <summary>The row's cells, one for each column of its grid.</summary>
-        public CellList Cells
+        public CellCollection Cells
         {
             get
             {
@@ -164,6 +174,9 @@ namespace Xceed.Grid
             for (int i = cells.Count - 1; i >= 0; i--)
             {
                 Cell cell = cells[i];
+                if (cell.parentColumn == null && cell.InitFieldName != null) cell.parentColumn = grid.Columns[cell.InitFieldName];
+                cell.parentRow = this;
+                if (cell.parentColumn == null && cell.InitFieldName != null) continue;
                 if (cell.ParentColumn == null || !grid.Columns.Contains(cell.ParentColumn)) cells.RemoveItemAt(i);
             }
             foreach (Column column in grid.Columns)
@@ -251,6 +264,12 @@ namespace Xceed.Grid
         public int Index => parentGrid?.DataRows.IndexOf(this) ?? -1;
 
         public bool IsBeingEdited => editing;
+
+        /// <summary>Whether the row grows to the height of the editor shown in it.</summary>
+        public bool FitHeightToEditors { get; set; }
+
+        /// <summary>Whether the sign that opens the detail grids is shown.</summary>
+        public ShowPlusMinus ShowPlusMinus { get; set; } = ShowPlusMinus.Auto;
 
         public void BeginEdit()
         {
@@ -347,6 +366,9 @@ namespace Xceed.Grid
         /// <summary>Title text; %ColumnTitle% and %GroupTitle% are replaced by the group's column title and title.</summary>
         public string TitleFormat { get; set; } = "%ColumnTitle%: %GroupTitle%";
 
+        /// <summary>The title as shown, with the placeholders of TitleFormat filled in.</summary>
+        public string Title => GetTitleToPaint();
+
         /// <summary>The group title with the placeholders of TitleFormat filled in.</summary>
         public string GetTitleToPaint()
         {
@@ -421,7 +443,10 @@ namespace Xceed.Grid
 
         public bool AllowSort { get; set; } = true;
 
-        public bool AllowGroupingModifications { get; set; } = true;
+        public bool AllowGroupingModification { get; set; } = true;
+
+        /// <summary>Whether the row stays shown when its grid is collapsed.</summary>
+        public bool VisibleWhenCollapsed { get; set; } = true;
 
         protected override void PaintBackground(GridPaintEventArgs e)
         {

@@ -65,8 +65,16 @@ namespace Xceed.Grid
 
     public class GroupAddedEventArgs : EventArgs
     {
-        public GroupAddedEventArgs(Group group) { Group = group; }
+        public GroupAddedEventArgs(Group group, DataRow dataRow)
+        {
+            Group = group;
+            DataRow = dataRow;
+        }
+
         public Group Group { get; }
+
+        /// <summary>The first data row of the new group.</summary>
+        public DataRow DataRow { get; }
     }
 
     public delegate void GroupAddedEventHandler(object sender, GroupAddedEventArgs e);
