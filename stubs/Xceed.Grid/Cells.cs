@@ -74,6 +74,7 @@ namespace Xceed.Grid
             base.CopyFrom(template);
             if (template is Cell cell)
             {
+                EditLeft = cell.EditLeft;
                 cellViewer = cell.cellViewer;
                 cellEditor = cell.cellEditor;
                 formatSpecifier = cell.formatSpecifier;
@@ -214,6 +215,11 @@ namespace Xceed.Grid
         public void EnterEdit() => GridControl?.BeginCellEdit(this);
 
         public void LeaveEdit(bool commit) => GridControl?.EndCellEdit(commit);
+
+        /// <summary>Raised when an edit of the cell has ended.</summary>
+        public event EventHandler EditLeft;
+
+        internal void RaiseEditLeft() => EditLeft?.Invoke(this, EventArgs.Empty);
 
         public Theme Theme => Theme.Instance;
 

@@ -298,9 +298,10 @@ namespace Xceed.Grid
     /// <summary>The small box at the left of one row, inside the row selector pane.</summary>
     public class RowSelector : VisualGridElement
     {
-        internal Row Row;
-
         internal RowSelector(Row row) { Row = row; }
+
+        /// <summary>The row the selector belongs to.</summary>
+        public Row Row { get; }
 
         public override GridControl GridControl => Row.GridControl;
 
@@ -316,6 +317,7 @@ namespace Xceed.Grid
     {
         public bool Visible { get; set; } = true;
         public int Width { get; set; } = 20;
+        public int Height { get; set; }
         public Color BackColor { get; set; } = Color.Empty;
 
         internal GroupMargin Clone() => (GroupMargin)MemberwiseClone();

@@ -396,6 +396,7 @@ namespace Xceed.Grid
             if (refocus) Focus();
             if (commit && cell.ParentRow is DataRow row && row.ParentGrid != null) row.ParentGrid.RowsChanged();
             Invalidate();
+            cell.RaiseEditLeft();
         }
 
         private void OnEditorKeyDown(object sender, KeyEventArgs e)

@@ -72,7 +72,7 @@ namespace Xceed.SmartUI.Controls.MenuBar
 
         internal override bool IsChecked => isChecked;
 
-        internal override void ItemClicked()
+        internal override void ItemClicked(ClickSource source)
         {
             if (Grouped)
             {
@@ -82,7 +82,7 @@ namespace Xceed.SmartUI.Controls.MenuBar
                 Checked = true;
             }
             else Checked = !Checked;
-            base.ItemClicked();
+            base.ItemClicked(source);
         }
     }
 
@@ -156,7 +156,7 @@ namespace Xceed.SmartUI.Controls.ExplorerTaskPane
         protected override void LayoutItems(Graphics graphics)
         {
             Rectangle area = DisplayRectangle;
-            area.Inflate(-4, -4);
+            area.Inflate(-MarginWidth, -4);
             int y = area.Y;
             foreach (SmartItem item in Items)
             {
@@ -176,13 +176,20 @@ namespace Xceed.SmartUI.Controls.ExplorerTaskPane
             }
         }
 
+        /// <summary>Space at the left and right of the groups.</summary>
+        public int MarginWidth { get; set; } = 4;
+
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);
             foreach (Group group in Items.OfType<Group>())
-                if (group.Visible && !group.Collapsed)
-                    foreach (SmartItem task in group.Items)
-                        if (task.Visible) task.PaintItem(e.Graphics);
+            {
+                if (!group.Visible || group.Collapsed || group.Items.Count == 0) continue;
+                Rectangle area = Rectangle.Union(group.Items[0].Bounds, group.Items[group.Items.Count - 1].Bounds);
+                group.PaintTasksBackground(new SmartPaintEventArgs(e.Graphics, area, group));
+                foreach (SmartItem task in group.Items)
+                    if (task.Visible) task.PaintItem(e.Graphics);
+            }
         }
 
         internal override SmartItem ItemAt(Point point)
@@ -224,16 +231,21 @@ namespace Xceed.SmartUI.Controls.ExplorerTaskPane
             set => Collapsed = !value;
         }
 
-        internal override void ItemClicked()
+        internal override void ItemClicked(ClickSource source)
         {
             Collapsed = !Collapsed;
-            base.ItemClicked();
+            base.ItemClicked(source);
         }
 
         protected override void PaintBackground(SmartItemPaintEventArgs e)
         {
             e.Graphics.FillRectangle(SystemBrushes.Control, e.Bounds);
         }
+
+        /// <summary>Paints behind the group's tasks.</summary>
+        protected virtual void PaintItemsBackground(SmartPaintEventArgs e) { }
+
+        internal void PaintTasksBackground(SmartPaintEventArgs e) => PaintItemsBackground(e);
 
         protected override void PaintForeground(SmartItemPaintEventArgs e)
         {
@@ -273,9 +285,26 @@ namespace Xceed.SmartUI.Controls.CheckedListBox
         }
 
         protected override bool Vertical => true;
+
+        private SmartItem selectedItem;
+
+        /// <summary>The item last clicked; it is drawn highlighted.</summary>
+        public SmartItem SelectedItem
+        {
+            get => selectedItem;
+            set
+            {
+                if (selectedItem == value) return;
+                selectedItem = value;
+                Invalidate();
+                SelectedItemChanged?.Invoke(this, EventArgs.Empty);
+            }
+        }
+
+        public event EventHandler SelectedItemChanged;
     }
 
-    /// <summary>An entry of a checked list; a click toggles its check box.</summary>
+    /// <summary>An entry of a checked list; a click on the box toggles it, a click on the text selects it.</summary>
     public class CheckedListBoxItem : SmartItem
     {
         private bool isChecked;
@@ -301,10 +330,18 @@ namespace Xceed.SmartUI.Controls.CheckedListBox
 
         internal override bool IsChecked => isChecked;
 
-        internal override void ItemClicked()
+        internal override void ItemClicked(ClickSource source)
         {
-            Checked = !Checked;
-            base.ItemClicked();
+            var list = ParentSmartControl as SmartCheckedListBox;
+            if (list != null) list.SelectedItem = this;
+            if (source != ClickSource.Mouse || list == null || Cursor.Position.X - list.PointToScreen(Bounds.Location).X < 20) Checked = !Checked;
+            base.ItemClicked(source);
+        }
+
+        protected override void PaintBackground(SmartItemPaintEventArgs e)
+        {
+            if ((ParentSmartControl as SmartCheckedListBox)?.SelectedItem == this)
+                e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds);
         }
 
         protected override Size CalculateSize(Graphics graphics, Font font, StringFormat format)
@@ -317,7 +354,8 @@ namespace Xceed.SmartUI.Controls.CheckedListBox
         {
             var box = new Rectangle(e.Bounds.X + 2, e.Bounds.Y + (e.Bounds.Height - 13) / 2, 13, 13);
             ControlPaint.DrawCheckBox(e.Graphics, box, (isChecked ? ButtonState.Checked : ButtonState.Normal) | ButtonState.Flat);
-            using (var brush = new SolidBrush(Enabled ? ForeColor : SystemColors.GrayText))
+            bool selected = (ParentSmartControl as SmartCheckedListBox)?.SelectedItem == this;
+            using (var brush = new SolidBrush(!Enabled ? SystemColors.GrayText : selected ? SystemColors.HighlightText : ForeColor))
             using (var format = new StringFormat { LineAlignment = StringAlignment.Center, FormatFlags = StringFormatFlags.NoWrap })
                 e.Graphics.DrawString(Text, Font, brush, new Rectangle(box.Right + 4, e.Bounds.Y, Math.Max(0, e.Bounds.Right - box.Right - 4), e.Bounds.Height), format);
         }

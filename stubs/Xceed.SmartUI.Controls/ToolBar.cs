@@ -42,7 +42,7 @@ namespace Xceed.SmartUI.Controls.ToolBar
 
         internal override bool IsSeparator => true;
 
-        internal override void ItemClicked() { }
+        internal override void ItemClicked(ClickSource source) { }
     }
 
     /// <summary>A button that stays pressed while checked; a click toggles it.</summary>
@@ -66,10 +66,10 @@ namespace Xceed.SmartUI.Controls.ToolBar
 
         internal override bool IsChecked => isChecked;
 
-        internal override void ItemClicked()
+        internal override void ItemClicked(ClickSource source)
         {
             Checked = !Checked;
-            base.ItemClicked();
+            base.ItemClicked(source);
         }
 
         protected override void PaintBackground(SmartItemPaintEventArgs e)
@@ -141,6 +141,11 @@ namespace Xceed.SmartUI.Controls.ToolBar
 
         public TextBox TextBox => textBox;
 
+        /// <summary>The text box the tool shows.</summary>
+        public TextBox VirtualTextBox => textBox;
+
+        public bool Focused => textBox.Focused;
+
         public event KeyEventHandler KeyDown;
 
         protected virtual void OnKeyDown(KeyEventArgs e) => KeyDown?.Invoke(this, e);
@@ -148,7 +153,7 @@ namespace Xceed.SmartUI.Controls.ToolBar
         public int TextBoxWidth { get; set; } = 120;
 
         protected override Size CalculateSize(Graphics graphics, Font font, StringFormat format) =>
-            new Size(TextBoxWidth + 4, Math.Max(20, textBox.PreferredHeight + 2));
+            new Size(FixedWidth > 0 ? FixedWidth : TextBoxWidth + 4, Math.Max(20, textBox.PreferredHeight + 2));
 
         protected override void PaintForeground(SmartItemPaintEventArgs e) { }
 
@@ -211,7 +216,7 @@ namespace Xceed.SmartUI.Controls.ToolBar
         public int ComboBoxWidth { get; set; } = 150;
 
         protected override Size CalculateSize(Graphics graphics, Font font, StringFormat format) =>
-            new Size(ComboBoxWidth + 4, Math.Max(20, comboBox.PreferredHeight + 2));
+            new Size(FixedWidth > 0 ? FixedWidth : ComboBoxWidth + 4, Math.Max(20, comboBox.PreferredHeight + 2));
 
         protected override void PaintForeground(SmartItemPaintEventArgs e) { }
 

@@ -15,8 +15,16 @@ namespace Xceed.SmartUI
     /// A control that shows smart items in a row (toolbars, status bars) or a column (task
     /// panes, lists). A click on an item with sub-items drops them down as a menu.
     /// </summary>
-    public class SmartControl : Control
+    public class SmartControl : Control, ISupportInitialize
     {
+        public void BeginInit() => SuspendLayout();
+
+        public void EndInit()
+        {
+            ResumeLayout(false);
+            InvalidateItemLayout();
+        }
+
         private readonly ToolTip toolTip = new ToolTip();
         private bool layoutDirty = true;
         private SmartItem hover, pressed;
@@ -36,6 +44,9 @@ namespace Xceed.SmartUI
         public SmartItemCollection Items { get; }
 
         public UIStyle.UIStyle UIStyle { get; set; } = SmartUI.UIStyle.UIStyle.Office2003;
+
+        /// <summary>Assembly holding the images of a custom style; the stand-in draws its own plain look.</summary>
+        public System.Reflection.Assembly UIStyleResourceAssembly { get; set; }
 
         public event SmartItemClickEventHandler ItemClick;
 
@@ -68,7 +79,8 @@ namespace Xceed.SmartUI
             var visible = Items.Cast<SmartItem>().Where(i => i.Visible).ToList();
             var sizes = visible.Select(i => i.Measure(graphics)).ToList();
             Rectangle area = DisplayRectangle;
-            area.Inflate(-2, -2);
+            Padding margins = Items.Margins;
+            area = new Rectangle(area.X + margins.Left, area.Y + margins.Top, Math.Max(0, area.Width - margins.Horizontal), Math.Max(0, area.Height - margins.Vertical));
             if (Vertical)
             {
                 int y = area.Y;
@@ -139,6 +151,7 @@ namespace Xceed.SmartUI
             if (hover != null) hover.mouseOver = false;
             hover = item;
             if (item != null) item.mouseOver = true;
+            Cursor = item?.Cursor ?? Cursors.Default;
             toolTip.SetToolTip(this, item?.ToolTipText);
             Invalidate();
         }
@@ -172,7 +185,7 @@ namespace Xceed.SmartUI
             if (item.Items.Count > 0 && (item.HitTest(local) == SmartItemSection.ShowDropDown || item.DropsDownOnClick))
                 ShowDropDown(item);
             else
-                item.ItemClicked();
+                item.ItemClicked(ClickSource.Mouse);
         }
 
         /// <summary>Shows an item's sub-items as a menu under it.</summary>
@@ -200,7 +213,7 @@ namespace Xceed.SmartUI
                 var menuItem = new ToolStripMenuItem(item.Text, item.Image) { Enabled = item.Enabled, Checked = item.IsChecked, ToolTipText = item.ToolTipText };
                 SmartItem source = item;
                 if (item.Items.Count > 0) Fill(menuItem.DropDownItems, item.Items);
-                else menuItem.Click += (s, e) => source.ItemClicked();
+                else menuItem.Click += (s, e) => source.ItemClicked(ClickSource.Mouse);
                 target.Add(menuItem);
             }
         }
@@ -238,9 +251,19 @@ namespace Xceed.SmartUI
             return items.Count - 1;
         }
 
-        public void AddRange(SmartItem[] newItems)
+        public void AddRange(object[] newItems)
         {
-            foreach (SmartItem item in newItems) Add(item);
+            foreach (object item in newItems) Add((SmartItem)item);
+        }
+
+        /// <summary>Space kept around the items.</summary>
+        public Padding Margins { get; set; } = new Padding(2);
+
+        internal void Move(SmartItem item, int index)
+        {
+            if (!items.Remove(item)) return;
+            items.Insert(Math.Max(0, Math.Min(index, items.Count)), item);
+            Changed();
         }
 
         public void Insert(int index, SmartItem item)
@@ -248,8 +271,10 @@ namespace Xceed.SmartUI
             if (item == null) return;
             item.parentControl = ownerControl;
             item.parentItem = ownerItem;
+            item.Owner = this;
             items.Insert(Math.Min(index, items.Count), item);
             Changed();
+            item.AddedToCollection();
         }
 
         public void Remove(SmartItem item)
@@ -259,6 +284,7 @@ namespace Xceed.SmartUI
             hosted?.Parent?.Controls.Remove(hosted);
             item.parentControl = null;
             item.parentItem = null;
+            item.Owner = null;
             Changed();
         }
 

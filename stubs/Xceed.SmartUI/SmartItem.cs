@@ -15,10 +15,21 @@ namespace Xceed.SmartUI
     /// <summary>Filters items by state when walking a collection.</summary>
     public enum SmartItemState { AnyState, Visible, Enabled }
 
+    /// <summary>What made an item click: the mouse, the keyboard or code (DoClick).</summary>
+    public enum ClickSource { Mouse, Keyboard, Code }
+
     public class SmartItemClickEventArgs : EventArgs
     {
-        public SmartItemClickEventArgs(SmartItem item) { Item = item; }
+        public SmartItemClickEventArgs(SmartItem item) : this(item, ClickSource.Mouse) { }
+
+        public SmartItemClickEventArgs(SmartItem item, ClickSource source)
+        {
+            Item = item;
+            Source = source;
+        }
+
         public SmartItem Item { get; }
+        public ClickSource Source { get; }
     }
 
     public delegate void SmartItemClickEventHandler(object sender, SmartItemClickEventArgs e);
@@ -232,8 +243,81 @@ namespace Xceed.SmartUI
 
         public event SmartItemClickEventHandler Click;
 
+        /// <summary>Clicks the item from code, as a click of the mouse would.</summary>
+        public void DoClick() => ItemClicked(ClickSource.Code);
+
         /// <summary>Raises Click on the item and ItemClick on its control.</summary>
-        public void PerformClick() => OnClick(new SmartItemClickEventArgs(this));
+        public void PerformClick() => DoClick();
+
+        /// <summary>Fixed width of the item, or 0 to size it to its content.</summary>
+        public int Width
+        {
+            get => width > 0 ? width : Bounds.Width;
+            set
+            {
+                width = value;
+                InvalidateLayout();
+            }
+        }
+
+        private int width;
+
+        internal int FixedWidth => width;
+
+        /// <summary>Position of the item among its siblings; setting it moves the item.</summary>
+        public int Index
+        {
+            get => Owner?.IndexOf(this) ?? -1;
+            set => Owner?.Move(this, value);
+        }
+
+        internal SmartItemCollection Owner;
+
+        /// <summary>Called when the item has been put into a collection.</summary>
+        protected virtual void OnAddedToCollection(EventArgs e) { }
+
+        internal void AddedToCollection() => OnAddedToCollection(EventArgs.Empty);
+
+        /// <summary>Size the image is drawn at; its own size unless set.</summary>
+        public Size ImageSize
+        {
+            get => !imageSize.IsEmpty ? imageSize : image?.Size ?? Size.Empty;
+            set
+            {
+                imageSize = value;
+                InvalidateLayout();
+            }
+        }
+
+        private Size imageSize = Size.Empty;
+
+        /// <summary>The size the item asks for.</summary>
+        public Size IdealSize
+        {
+            get
+            {
+                using (var bitmap = new Bitmap(1, 1))
+                using (Graphics graphics = Graphics.FromImage(bitmap))
+                    return Measure(graphics);
+            }
+        }
+
+        /// <summary>The part of the item's bounds its content is drawn in.</summary>
+        public Rectangle DisplayRectangle
+        {
+            get
+            {
+                Rectangle r = Bounds;
+                r.Inflate(-2, -2);
+                return r;
+            }
+        }
+
+        /// <summary>Mouse cursor over the item.</summary>
+        public Cursor Cursor { get; set; }
+
+        /// <summary>Scrolls the item's control until the item shows.</summary>
+        public void EnsureVisible() => Invalidate();
 
         protected virtual void OnClick(SmartItemClickEventArgs e)
         {
@@ -241,7 +325,7 @@ namespace Xceed.SmartUI
             ParentSmartControl?.RaiseItemClick(e);
         }
 
-        internal void RaiseClick() => OnClick(new SmartItemClickEventArgs(this));
+        internal void RaiseClick(ClickSource source) => OnClick(new SmartItemClickEventArgs(this, source));
 
         /// <summary>Size of the item: its image and text with some padding.</summary>
         protected virtual Size CalculateSize(Graphics graphics, Font font, StringFormat format)
@@ -249,8 +333,8 @@ namespace Xceed.SmartUI
             int width = 6, height = 20;
             if (image != null)
             {
-                width += image.Width + 2;
-                height = Math.Max(height, image.Height + 6);
+                width += ImageSize.Width + 2;
+                height = Math.Max(height, ImageSize.Height + 6);
             }
             if (!string.IsNullOrEmpty(Text))
             {
@@ -265,7 +349,10 @@ namespace Xceed.SmartUI
         internal Size Measure(Graphics graphics)
         {
             using (var format = new StringFormat(StringFormat.GenericDefault))
-                return CalculateSize(graphics, Font, format);
+            {
+                Size size = CalculateSize(graphics, Font, format);
+                return width > 0 ? new Size(width, size.Height) : size;
+            }
         }
 
         internal virtual bool HasDropDownArrow => false;
@@ -305,9 +392,10 @@ namespace Xceed.SmartUI
             int x = r.X + 3;
             if (image != null)
             {
-                if (Enabled) e.Graphics.DrawImage(image, x, r.Y + (r.Height - image.Height) / 2, image.Width, image.Height);
-                else ControlPaint.DrawImageDisabled(e.Graphics, image, x, r.Y + (r.Height - image.Height) / 2, SystemColors.Control);
-                x += image.Width + 2;
+                Size size = ImageSize;
+                if (Enabled) e.Graphics.DrawImage(image, x, r.Y + (r.Height - size.Height) / 2, size.Width, size.Height);
+                else ControlPaint.DrawImageDisabled(e.Graphics, image, x, r.Y + (r.Height - size.Height) / 2, SystemColors.Control);
+                x += size.Width + 2;
             }
             int arrow = Items.Count > 0 && HasDropDownArrow ? 12 : 0;
             if (!string.IsNullOrEmpty(Text))
@@ -343,6 +431,6 @@ namespace Xceed.SmartUI
         /// <summary>True for items whose click opens their sub-items instead of acting.</summary>
         internal virtual bool DropsDownOnClick => false;
 
-        internal virtual void ItemClicked() => RaiseClick();
+        internal virtual void ItemClicked(ClickSource source) => RaiseClick(source);
     }
 }
