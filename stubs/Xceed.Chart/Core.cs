@@ -22,9 +22,14 @@ namespace Xceed.Chart.Core
     public enum PredefinedLegendStyle { None, Label, LabelPercent }
     public enum AppearanceFillMode { Series, DataPoint }
     public enum PieLabelMode { DataPointLabel, Spider }
-    public enum MultiAreaMode { Series, Stacked }
-    public enum BarStyle { Bar, Cone, InvertedCone }
-    public enum MajorTickModeNumeric { Auto, FromList }
+    public enum MultiAreaMode { Series, Stacked, Overlapped }
+    public enum BarStyle { Bar, UpArrow, DownArrow }
+    public enum MajorTickModeNumeric { Auto, ExplicitValues }
+
+    public class NumericScale
+    {
+        public MajorTickModeNumeric MajorTickMode { get; set; } = MajorTickModeNumeric.Auto;
+    }
 
     /// <summary>A wall of the chart's box.</summary>
     public class ChartWall
@@ -67,6 +72,14 @@ namespace Xceed.Chart.Core
         public List<string> Labels { get; } = new List<string>();
         public AxisScaleMode ScaleMode { get; set; } = AxisScaleMode.Dimension;
         public PredefinedTextLayout TextLayout { get; private set; }
+        public NumericScale NumericScale { get; } = new NumericScale();
+        /// <summary>Values the ticks are drawn at when NumericScale.MajorTickMode is ExplicitValues.</summary>
+        public List<double> MajorTicks { get; } = new List<double>();
+
+        internal IEnumerable<double> Ticks(double min, double max) =>
+            NumericScale.MajorTickMode == MajorTickModeNumeric.ExplicitValues && MajorTicks.Count > 0
+                ? MajorTicks.Where(v => v >= min && v <= max)
+                : Enumerable.Range(0, 6).Select(i => min + (max - min) * i / 5);
         internal readonly HashSet<ChartWallType> MajorWalls = new HashSet<ChartWallType>();
 
         public void SetPredefinedTextLayout(PredefinedTextLayout layout) => TextLayout = layout;
@@ -117,6 +130,7 @@ namespace Xceed.Chart.Core
         public double X;
         public string Label;
         public FillEffect Fill;
+        public double SizeX, SizeY;
     }
 
     /// <summary>Base of every series: its points, legend, labels and markers.</summary>
@@ -180,6 +194,10 @@ namespace Xceed.Chart.Core
 
     public class ShapeSeries : Series
     {
+        /// <summary>Adds a shape at (x, y); its sizes are in the units of the axes.</summary>
+        public void AddShape(double y, double x, double z, double sizeX, double sizeY, double sizeZ) =>
+            Points.Add(new DataPoint { Value = y, X = x, SizeX = sizeX, SizeY = sizeY });
+
         public BarStyle ShapeStyle { get; set; } = BarStyle.Bar;
         public FillEffect ShapeFillEffect { get; } = new FillEffect(Color.Gray);
         public float Size { get; set; } = 1;
@@ -299,9 +317,8 @@ namespace Xceed.Chart.Core
                 if (axisX.Visible) g.DrawLine(pen, r.X, Y(Math.Max(minY, 0)), r.Right, Y(Math.Max(minY, 0)));
             }
             if (axisY.Visible)
-                for (int i = 0; i <= 5; i++)
+                foreach (double v in axisY.Ticks(minY, maxY))
                 {
-                    double v = minY + (maxY - minY) * i / 5;
                     using (var grid = new Pen(Color.Gainsboro)) g.DrawLine(grid, r.X, Y(v), r.Right, Y(v));
                     var text = new TextProperties { Font = axisY.Text.Font, HorzAlign = HorzAlign.Right };
                     text.Draw(g, v.ToString("#,##0.##", CultureInfo.CurrentCulture), new PointF(r.X - 3, Y(v)));
@@ -318,9 +335,8 @@ namespace Xceed.Chart.Core
                 if (axisX.Labels.Count > 0)
                     for (int i = 0; i < axisX.Labels.Count; i++) text.Draw(g, axisX.Labels[i], new PointF(X(i), r.Bottom + 3));
                 else
-                    for (int i = 0; i <= 5; i++)
+                    foreach (double v in axisX.Ticks(minX, maxX))
                     {
-                        double v = minX + (maxX - minX) * i / 5;
                         text.Draw(g, v.ToString("#,##0.##", CultureInfo.CurrentCulture), new PointF(X(v), r.Bottom + 3));
                     }
             }
@@ -351,12 +367,17 @@ namespace Xceed.Chart.Core
                             foreach (PointF p in pts) g.FillEllipse(brush, p.X - size / 2, p.Y - size / 2, size, size);
                         break;
                     case ShapeSeries shape:
-                        float side = Math.Max(4, r.Width * shape.Size / 100f);
                         using (var brush = new SolidBrush(shape.ShapeFillEffect.Color))
-                            foreach (PointF p in pts)
+                            for (int i = 0; i < pts.Length; i++)
                             {
-                                bool up = shape.ShapeStyle != BarStyle.InvertedCone;
-                                g.FillPolygon(brush, new[] { new PointF(p.X - side / 2, up ? p.Y : p.Y - side), new PointF(p.X + side / 2, up ? p.Y : p.Y - side), new PointF(p.X, up ? p.Y - side : p.Y) });
+                                DataPoint dp = shape.Points[i];
+                                float w = Math.Max(4, (float)(dp.SizeX / (maxX - minX) * r.Width));
+                                float h = Math.Max(4, (float)(dp.SizeY / (maxY - minY) * r.Height));
+                                PointF p = pts[i];
+                                bool up = shape.ShapeStyle != BarStyle.DownArrow;
+                                g.FillPolygon(brush, up
+                                    ? new[] { new PointF(p.X - w / 2, p.Y + h / 2), new PointF(p.X + w / 2, p.Y + h / 2), new PointF(p.X, p.Y - h / 2) }
+                                    : new[] { new PointF(p.X - w / 2, p.Y - h / 2), new PointF(p.X + w / 2, p.Y - h / 2), new PointF(p.X, p.Y + h / 2) });
                             }
                         break;
                 }

@@ -46,12 +46,25 @@ namespace Xceed.Chart.Standard
 
         public void SetTransparencyPercent(float percent) => transparency = Math.Max(0, Math.Min(100, percent));
 
+        /// <summary>Fills with a hatch of two colours.</summary>
+        public void SetPattern(System.Drawing.Drawing2D.HatchStyle style, Color foreColor, Color backColor)
+        {
+            hatch = style;
+            color = foreColor;
+            endColor = backColor;
+            hatched = true;
+        }
+
+        private System.Drawing.Drawing2D.HatchStyle hatch;
+        private bool hatched;
+
         internal GradientStyle Style;
 
         internal Color Color => Color.FromArgb((int)(255 * (100 - transparency) / 100), color);
 
         internal Brush CreateBrush(RectangleF bounds)
         {
+            if (hatched) return new System.Drawing.Drawing2D.HatchBrush(hatch, Color, endColor);
             if (endColor.IsEmpty || bounds.Width <= 0 || bounds.Height <= 0) return new SolidBrush(Color);
             var end = Color.FromArgb((int)(255 * (100 - transparency) / 100), endColor);
             return new System.Drawing.Drawing2D.LinearGradientBrush(bounds, Color, end,

@@ -9,7 +9,19 @@ using System.Windows.Forms;
 
 namespace Xceed.DockingWindows
 {
-    public enum ToolWindowState { Docked, AutoHide, Floating, Hidden }
+    /// <summary>
+    /// How a tool window shows. The callers name the docked state also Open and the folded
+    /// state also Contracted; both names stand for the same value.
+    /// </summary>
+    public enum ToolWindowState
+    {
+        Docked,
+        AutoHide,
+        Floating,
+        Hidden,
+        Open = Docked,
+        Contracted = AutoHide
+    }
 
     /// <summary>Look of the tool windows' captions.</summary>
     public class CaptionAppearance
@@ -51,8 +63,14 @@ namespace Xceed.DockingWindows
     /// <summary>
     /// Puts the tool windows at the left of the host and lets the client control fill the rest.
     /// </summary>
-    public class DockLayoutManager
+    public class DockLayoutManager : IDisposable
     {
+        /// <summary>Takes the tool windows out of the host.</summary>
+        public void Dispose()
+        {
+            foreach (ToolWindow window in ToolWindows) window.Parent?.Controls.Remove(window);
+        }
+
         private int suspended;
 
         public DockLayoutManager(Control hostControl, Control clientControl)

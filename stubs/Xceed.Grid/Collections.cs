@@ -81,26 +81,26 @@ namespace Xceed.Grid.Collections
 
         public Row this[int index] => (Row)InnerList[index];
 
-        public void Add(Row row)
+        public virtual void Add(Row row)
         {
             if (row == null) return;
             InnerList.Add(row);
             Attach(row);
         }
 
-        public void Insert(int index, Row row)
+        public virtual void Insert(int index, Row row)
         {
             InnerList.Insert(index, row);
             Attach(row);
         }
 
-        public void Remove(Row row)
+        public virtual void Remove(Row row)
         {
             InnerList.Remove(row);
             owner.GridControl?.InvalidateLayout();
         }
 
-        public void Clear()
+        public virtual void Clear()
         {
             InnerList.Clear();
             owner.GridControl?.InvalidateLayout();
@@ -199,6 +199,13 @@ namespace Xceed.Grid.Collections
 
         public void Add(Column column) => Add(column, SortDirection.Ascending);
 
+        /// <summary>Sorts also by the column of a field name.</summary>
+        public void Add(string fieldName, bool ascending)
+        {
+            Column column = grid.Columns[fieldName];
+            if (column != null) Add(column, ascending ? SortDirection.Ascending : SortDirection.Descending);
+        }
+
         public void AddRange(Column[] columns)
         {
             foreach (Column column in columns) Add(column);
@@ -292,15 +299,15 @@ namespace Xceed.Grid.Collections
     }
 
     /// <summary>The selected rows of a grid control.</summary>
-    public class SelectedRowList : GridList
+    public class SelectedRowList : RowList
     {
         private readonly GridControl grid;
 
-        internal SelectedRowList(GridControl grid) { this.grid = grid; }
+        internal SelectedRowList(GridControl grid) : base(null) { this.grid = grid; }
 
-        public Row this[int index] => (Row)InnerList[index];
+        public override void Insert(int index, Row row) => Add(row);
 
-        public void Add(Row row)
+        public override void Add(Row row)
         {
             if (row == null || !row.CanBeSelected || InnerList.Contains(row)) return;
             if (grid.SelectionMode == System.Windows.Forms.SelectionMode.One) InnerList.Clear();
@@ -309,14 +316,14 @@ namespace Xceed.Grid.Collections
             grid.SelectionChanged();
         }
 
-        public void Remove(Row row)
+        public override void Remove(Row row)
         {
             if (!InnerList.Contains(row)) return;
             InnerList.Remove(row);
             grid.SelectionChanged();
         }
 
-        public void Clear()
+        public override void Clear()
         {
             if (InnerList.Count == 0) return;
             InnerList.Clear();

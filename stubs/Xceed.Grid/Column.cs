@@ -123,6 +123,11 @@ namespace Xceed.Grid
             }
         }
 
+        /// <summary>Compares the values of the column when the rows are sorted by it.</summary>
+        public System.Collections.IComparer DataComparer { get; set; }
+
+        public event EventHandler SortDirectionChanged;
+
         public ICellEditor CellEditor
         {
             get => cellEditor;
@@ -155,6 +160,7 @@ namespace Xceed.Grid
                 if (sortDirection == value) return;
                 sortDirection = value;
                 parentGrid?.SortDirectionChanged(this);
+                SortDirectionChanged?.Invoke(this, EventArgs.Empty);
             }
         }
 

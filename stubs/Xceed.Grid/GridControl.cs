@@ -114,6 +114,7 @@ namespace Xceed.Grid
             {
                 EndCellEdit(false);
                 master.DataSource = value;
+                DataSourceChanged?.Invoke(this, EventArgs.Empty);
             }
         }
 
@@ -242,6 +243,8 @@ namespace Xceed.Grid
         public event EventHandler CurrentRowChanged;
         public event EventHandler CurrentCellChanged;
         public event EventHandler CurrentColumnChanged;
+        public event EventHandler GroupingUpdated;
+        public event EventHandler DataSourceChanged;
         public event EventHandler FirstVisibleColumnChanged;
         public event AddingDataRowEventHandler AddingDataRow;
         public event GroupAddedEventHandler GroupAdded;
@@ -258,6 +261,8 @@ namespace Xceed.Grid
         internal void RaiseGroupAdded(Group group, DataRow row) => GroupAdded?.Invoke(this, new GroupAddedEventArgs(group, row));
 
         internal void RaiseInitializingDetailGrid(DetailGrid grid) => InitializingDetailGrid?.Invoke(this, new InitializingDetailGridEventArgs(grid));
+
+        internal void RaiseGroupingUpdated() => GroupingUpdated?.Invoke(this, EventArgs.Empty);
 
         internal void SelectionChanged()
         {

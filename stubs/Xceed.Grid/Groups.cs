@@ -57,8 +57,11 @@ namespace Xceed.Grid
                 if (collapsed == value) return;
                 collapsed = value;
                 GridControl?.InvalidateLayout();
+                CollapsedChanged?.Invoke(this, EventArgs.Empty);
             }
         }
+
+        public event EventHandler CollapsedChanged;
 
         public void Expand() => Collapsed = false;
 
@@ -483,7 +486,8 @@ namespace Xceed.Grid
                     {
                         foreach (Column column in sortColumns)
                         {
-                            int c = CompareValues(x.row.Cells[column]?.Value, y.row.Cells[column]?.Value);
+                            object a = x.row.Cells[column]?.Value, b = y.row.Cells[column]?.Value;
+                            int c = column.DataComparer != null ? column.DataComparer.Compare(a, b) : CompareValues(a, b);
                             if (c != 0) return column.SortDirection == SortDirection.Descending ? -c : c;
                         }
                         return x.index.CompareTo(y.index);
@@ -503,6 +507,7 @@ namespace Xceed.Grid
                 {
                     BuildGroups(this, ordered, 0, "", collapsedState);
                 }
+                gridControl?.RaiseGroupingUpdated();
             }
             finally
             {
@@ -536,8 +541,11 @@ namespace Xceed.Grid
                 }
                 bucket.Add(row);
             }
-            bool descending = Columns[template.GroupBy]?.SortDirection == SortDirection.Descending;
-            buckets = buckets.OrderBy(b => b.Key, Comparer<object>.Create((a, b) => descending ? -CompareValues(a, b) : CompareValues(a, b))).ToList();
+            Column groupColumn = Columns[template.GroupBy];
+            bool descending = groupColumn?.SortDirection == SortDirection.Descending;
+            IComparer comparer = groupColumn?.DataComparer;
+            Comparison<object> compare = (a, b) => comparer != null ? comparer.Compare(a, b) : CompareValues(a, b);
+            buckets = buckets.OrderBy(b => b.Key, Comparer<object>.Create((a, b) => descending ? -compare(a, b) : compare(a, b))).ToList();
             foreach (KeyValuePair<object, List<DataRow>> bucket in buckets)
             {
                 Group group = template.Instantiate();

@@ -334,7 +334,7 @@ namespace Xceed.SmartUI.Controls.CheckedListBox
         {
             var list = ParentSmartControl as SmartCheckedListBox;
             if (list != null) list.SelectedItem = this;
-            if (source != ClickSource.Mouse || list == null || Cursor.Position.X - list.PointToScreen(Bounds.Location).X < 20) Checked = !Checked;
+            if (source != ClickSource.MouseOrKeyboard || list == null || Cursor.Position.X - list.PointToScreen(Bounds.Location).X < 20) Checked = !Checked;
             base.ItemClicked(source);
         }
 

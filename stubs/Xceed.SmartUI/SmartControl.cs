@@ -185,7 +185,7 @@ namespace Xceed.SmartUI
             if (item.Items.Count > 0 && (item.HitTest(local) == SmartItemSection.ShowDropDown || item.DropsDownOnClick))
                 ShowDropDown(item);
             else
-                item.ItemClicked(ClickSource.Mouse);
+                item.ItemClicked(ClickSource.MouseOrKeyboard);
         }
 
         /// <summary>Shows an item's sub-items as a menu under it.</summary>
@@ -213,7 +213,7 @@ namespace Xceed.SmartUI
                 var menuItem = new ToolStripMenuItem(item.Text, item.Image) { Enabled = item.Enabled, Checked = item.IsChecked, ToolTipText = item.ToolTipText };
                 SmartItem source = item;
                 if (item.Items.Count > 0) Fill(menuItem.DropDownItems, item.Items);
-                else menuItem.Click += (s, e) => source.ItemClicked(ClickSource.Mouse);
+                else menuItem.Click += (s, e) => source.ItemClicked(ClickSource.MouseOrKeyboard);
                 target.Add(menuItem);
             }
         }

@@ -16,11 +16,11 @@ namespace Xceed.SmartUI
     public enum SmartItemState { AnyState, Visible, Enabled }
 
     /// <summary>What made an item click: the mouse, the keyboard or code (DoClick).</summary>
-    public enum ClickSource { Mouse, Keyboard, Code }
+    public enum ClickSource { MouseOrKeyboard, Code }
 
     public class SmartItemClickEventArgs : EventArgs
     {
-        public SmartItemClickEventArgs(SmartItem item) : this(item, ClickSource.Mouse) { }
+        public SmartItemClickEventArgs(SmartItem item) : this(item, ClickSource.MouseOrKeyboard) { }
 
         public SmartItemClickEventArgs(SmartItem item, ClickSource source)
         {
@@ -245,6 +245,9 @@ namespace Xceed.SmartUI
 
         /// <summary>Clicks the item from code, as a click of the mouse would.</summary>
         public void DoClick() => ItemClicked(ClickSource.Code);
+
+        /// <summary>Clicks the item as if from the given source.</summary>
+        public void DoClick(ClickSource source) => ItemClicked(source);
 
         /// <summary>Raises Click on the item and ItemClick on its control.</summary>
         public void PerformClick() => DoClick();
