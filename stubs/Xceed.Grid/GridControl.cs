@@ -164,6 +164,9 @@ namespace Xceed.Grid
         }
 
         public bool AllowCellNavigation { get; set; } = true;
+
+        /// <summary>Whether a click selects rows; the current row still follows the clicks when not.</summary>
+        public new bool CanSelect { get; set; } = true;
         public Color GridLineColor { get; set; } = SystemColors.ControlLight;
         public Color GridLineBackColor { get; set; } = Color.Transparent;
         public DashStyle GridLineStyle { get; set; } = DashStyle.Solid;
@@ -861,7 +864,7 @@ namespace Xceed.Grid
 
         private void SelectByMouse(Row row)
         {
-            if (!row.CanBeSelected) return;
+            if (!row.CanBeSelected || !CanSelect) return;
             Keys modifiers = ModifierKeys;
             if (SelectionMode == SelectionMode.MultiExtended && (modifiers & Keys.Shift) != 0 && anchorRow != null)
             {

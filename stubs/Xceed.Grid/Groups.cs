@@ -272,14 +272,8 @@ namespace Xceed.Grid
             if (boundList != null) boundList.ListChanged -= OnListChanged;
             boundList = null;
             properties = null;
-            IList list = null;
-            if (dataSource != null)
-            {
-                list = ListBindingHelper.GetList(dataSource, dataMember) as IList;
-                properties = ListBindingHelper.GetListItemProperties(dataSource, dataMember, null);
-                if (list != null && list.Count > 0 && !(list is ITypedList) && (properties == null || properties.Count == 0))
-                    properties = TypeDescriptor.GetProperties(list[0]);
-            }
+            IList list = ResolveList(dataSource, dataMember);
+            properties = ItemProperties(list);
             if (properties != null)
             {
                 foreach (PropertyDescriptor property in properties)
@@ -301,6 +295,41 @@ namespace Xceed.Grid
             LoadRows(list);
             boundList = list as IBindingList;
             if (boundList != null) boundList.ListChanged += OnListChanged;
+        }
+
+        /// <summary>The list a data source stands for: a table's view, a data set's table, or the source itself.</summary>
+        private static IList ResolveList(object source, string member)
+        {
+            if (source == null) return null;
+            object list = source;
+            if (!string.IsNullOrEmpty(member))
+            {
+                if (source is DataSet set && set.Tables.Contains(member)) return set.Tables[member].DefaultView;
+                PropertyDescriptor property = TypeDescriptor.GetProperties(source)[member];
+                if (property != null) list = property.GetValue(source);
+            }
+            else if (source is DataSet set && set.Tables.Count > 0)
+            {
+                return set.Tables[0].DefaultView;
+            }
+            if (list is IListSource listSource) list = listSource.GetList();
+            if (list is IList result) return result;
+            if (list is IEnumerable items) return new ArrayList(items.Cast<object>().ToList());
+            return list == null ? null : new ArrayList { list };
+        }
+
+        /// <summary>The fields of the list's items: a typed list's, the item type's, or the first item's.</summary>
+        private static PropertyDescriptorCollection ItemProperties(IList list)
+        {
+            if (list == null) return null;
+            if (list is ITypedList typed) return typed.GetItemProperties(null);
+            foreach (System.Reflection.PropertyInfo indexer in list.GetType().GetProperties())
+            {
+                System.Reflection.ParameterInfo[] parameters = indexer.GetIndexParameters();
+                if (indexer.Name == "Item" && parameters.Length == 1 && parameters[0].ParameterType == typeof(int) && indexer.PropertyType != typeof(object))
+                    return TypeDescriptor.GetProperties(indexer.PropertyType);
+            }
+            return list.Count > 0 && list[0] != null ? TypeDescriptor.GetProperties(list[0]) : null;
         }
 
         private void LoadRows(IList list)
