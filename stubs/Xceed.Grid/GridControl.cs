@@ -763,7 +763,6 @@ namespace Xceed.Grid
                 Rectangle b = cell.Bounds;
                 if (b.IsEmpty || !cell.Visible) continue;
                 var local = new Rectangle(b.X - rowBounds.X, b.Y - rowBounds.Y, b.Width, b.Height);
-                if (!g.IsVisible(local)) continue;
                 GraphicsState state = g.Save();
                 g.IntersectClip(local);
                 g.TranslateTransform(local.X, local.Y);
