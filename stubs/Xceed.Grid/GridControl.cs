@@ -435,8 +435,9 @@ namespace Xceed.Grid
 
         private void PositionEditor()
         {
-            if (editedCell == null) return;
+            if (editedCell == null || inLayout) return;
             EnsureLayout();
+            PlaceAll();
             Rectangle bounds = editedCell.Bounds;
             activeEditor.Control.Bounds = bounds.IsEmpty ? new Rectangle(-1000, -1000, 10, 10) : bounds;
         }
@@ -477,8 +478,24 @@ namespace Xceed.Grid
 
         private void EnsureLayout()
         {
-            if (!layoutDirty || initCount > 0 || IsDisposed) return;
+            if (!layoutDirty || initCount > 0 || IsDisposed || inLayout) return;
             layoutDirty = false;
+            inLayout = true;
+            try
+            {
+                LayoutRows();
+            }
+            finally
+            {
+                inLayout = false;
+            }
+            PositionEditor();
+        }
+
+        private bool inLayout;
+
+        private void LayoutRows()
+        {
             fixedTop.Clear();
             scrolled.Clear();
             fixedBottom.Clear();
@@ -634,12 +651,6 @@ namespace Xceed.Grid
             int view = ContentArea.Width - SelectorWidth;
             if (x < scrollX) SetScrollX(x);
             else if (x + column.Width > scrollX + view) SetScrollX(x + column.Width - view);
-        }
-
-        protected override void OnLayout(LayoutEventArgs levent)
-        {
-            base.OnLayout(levent);
-            layoutDirty = true;
         }
 
         protected override void OnFontChanged(EventArgs e)
