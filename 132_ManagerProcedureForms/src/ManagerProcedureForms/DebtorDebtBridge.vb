@@ -142,7 +142,7 @@ Namespace ManagerProcedureForms
                 row.region2 = contact.region
                 row.a_address = contact.address
                 row.a_address2 = contact.addressf
-                row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Organization)
+                row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
                 Dim title As String
                 ' The short title wins. The full title is used only when stitle is empty, and the
                 ' same value goes into both lastname and ContactFullName.
@@ -177,7 +177,7 @@ Namespace ManagerProcedureForms
                     ' The result is a JSON string, or "" on cancel.
                     Dim invoice As Object = New Global.DebtorWorkerImport.SelectedInvoiceRow(Of Boolean, Object, Object, String, Guid)(True,
                         IIf(IsDBNull(row("payment_date")), String.Empty, DBCommon.StringDBValue(row, "payment_date", DBCommon.DBTypeEnum.DateTime)),
-                        IIf(IsDBNull(row("payer")), String.Empty, DBCommon.StringDBValue(row, "payer", DBCommon.DBTypeEnum.Text)),
+                        IIf(IsDBNull(row("payer")), String.Empty, DBCommon.StringDBValue(row, "payer", DBCommon.DBTypeEnum.String)),
                         row.amount.ToString().Replace(",", "."),
                         row.transaction_id)
                     Return New System.Web.Script.Serialization.JavaScriptSerializer().Serialize(invoice)
