@@ -112,6 +112,16 @@ Public NotInheritable Class Parser
         Return GetTextEntry(text, "(?<!\d)\d{6}(?!\d)", RegexOptions.None)
     End Function
 
+    ''' <summary>Who issued the passport and when: the text from the word "выдан" on.</summary>
+    Public Shared Function GetGivenPassport(text As String) As String
+        Return GetTextEntry(text, "(?<=выдан[ао]?\s*[:.,]?\s*)\S.*$", RegexOptions.IgnoreCase).Trim()
+    End Function
+
+    ''' <summary>The phone number written in the text (after "тел."), or an empty string.</summary>
+    Public Shared Function GetPhone(text As String) As String
+        Return GetTextEntry(text, "(?<=тел(\.|ефон)?\s*:?\s*)\+?[\d\s\-\(\)]{5,}\d", RegexOptions.IgnoreCase).Trim()
+    End Function
+
     ''' <summary>The bank account number (twenty digits) in the text.</summary>
     Public Shared Function GetAccount(text As String) As String
         Return GetTextEntry(text, "(?<!\d)\d{20}(?!\d)", RegexOptions.None)

@@ -74,4 +74,16 @@ Public Class UtilTests
         Assert.Equal("ул. Ленина, д. 1", Parser.GetAddressWithCountry(address))
         Assert.Equal("г. Москва", Parser.GetCity("101000, г. Москва, ул. Мясницкая, д. 7"))
     End Sub
+
+    <Fact>
+    Public Sub ImportedPassportAndContactDataSplitIntoFields()
+        Dim passport As String = "паспорт 45 06 123456 выдан ОВД Тверского р-на г. Москвы 12.03.2005"
+
+        Assert.Equal("4506", Parser.GetSeriesPassport(passport))
+        Assert.Equal("123456", Parser.GetNumberPassport(passport))
+        Assert.Equal("ОВД Тверского р-на г. Москвы 12.03.2005", Parser.GetGivenPassport(passport))
+        Assert.Equal("12.03.2005", Parser.GetData(passport))
+        Assert.Equal("8 (495) 123-45-67", Parser.GetPhone("125009, г. Москва, ул. Тверская, д. 1, тел. 8 (495) 123-45-67"))
+        Assert.Equal("40702810900000012345", Parser.GetAccount("р/с 40702810900000012345 в ПАО Банк, БИК 044525225"))
+    End Sub
 End Class
