@@ -18,6 +18,29 @@ Partial Public Class Settings
         ManagerDeptor2 = 4
         ManagerSRO = 5
         ManagerDeptor2Short = 6
+        ' The names other forms use for the same choices.
+        PMO = Manager
+        DOLZHNIK = Deptor
+        PMODOLZHNIK = ManagerDeptor
+        PMODOLZHNIKFIO = DeptorManager
+        PARTOPROC = ManagerDeptor2
+        PROCOPART = ManagerDeptor2Short
+        AU = ManagerSRO
+        ' The two choices that print the debtor's short name.
+        DebtorShortName = ManagerDeptor2
+        DebtorShortNameWoINNAndOGRN = ManagerDeptor2Short
+        ShortNameKA = ManagerDeptor2
+        ShortNameUF = ManagerDeptor2Short
+        ParentDebtor = ManagerDeptor2
+        DebtorShortSro = ManagerDeptor2Short
+        ShortForName = ManagerDeptor2
+        LastNameAndInitials = ManagerDeptor2Short
+        Header = ManagerDeptor2
+        FooterDebtor = ManagerDeptor2Short
+        НаименованиеДолжникаКраткое = ManagerDeptor2
+        Псевдоним_должника = ManagerDeptor2Short
+        Debitor = ManagerDeptor2
+        DebitorAddress = ManagerDeptor2Short
     End Enum
 
     ''' <summary>The queues of the creditors' claims register (the numbers kept in the claims' queue column).</summary>

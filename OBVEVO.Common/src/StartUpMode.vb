@@ -4,4 +4,9 @@ Public Enum StartUpMode
     Manual = 1
     Automatic = 2
     Repair = 3
+    ' The names the other half of the program uses for the same modes.
+    FirstStartProgramNoRetry = NotDefined
+    StartProgramNoRetry = Manual
+    StartProgramAllowRetry = Automatic
+    С_Сервер = Repair
 End Enum
