@@ -84,9 +84,16 @@ namespace Microsoft.Office.Interop.Excel
         Borders Borders { get; }
         Font Font { get; }
         Interior Interior { get; }
+        Characters Characters { get; }
         dynamic Merge([Optional] object Across);
         dynamic AutoFit();
         dynamic Select();
+    }
+    [ComImport, Guid("4b8e0d57-3c07-4f35-9d3e-6f2a8f1c5b21")]
+    public interface Characters
+    {
+        Characters this[[Optional] object Start, [Optional] object Length] { get; }
+        Font Font { get; }
     }
     [ComImport, Guid("e472191e-2d8f-3802-565e-2e18138a3c69")]
     public interface Borders
@@ -113,6 +120,7 @@ namespace Microsoft.Office.Interop.Excel
     public interface Window
     {
         bool DisplayGridlines { get; set; }
+        string Caption { get; set; }
         dynamic Zoom { get; set; }
     }
     [ComImport, Guid("9f3ce17c-b162-be8e-0f3d-989b89da5289")]

@@ -36,6 +36,7 @@ namespace Microsoft.Office.Interop.Excel
     {
         public bool DisplayGridlines { get; set; } = true;
         public dynamic Zoom { get; set; } = 100;
+        public string Caption { get; set; } = "Microsoft Excel";
     }
 
     public class WorkbooksImpl : Workbooks
@@ -281,6 +282,7 @@ namespace Microsoft.Office.Interop.Excel
         public Borders Borders { get; } = new BordersImpl();
         public Font Font { get; } = new FontImpl();
         public Interior Interior { get; } = new InteriorImpl();
+        public Characters Characters => new CharactersImpl();
         public dynamic Merge([Optional] object Across) => true;
         public dynamic AutoFit() => true;
         public dynamic Select() => true;
@@ -300,6 +302,13 @@ namespace Microsoft.Office.Interop.Excel
         public dynamic Size { get; set; } = 11;
         public dynamic Name { get; set; } = "Calibri";
         public dynamic Color { get; set; }
+    }
+
+    /// <summary>Characters of a cell's text: their font is kept as set, not written.</summary>
+    public class CharactersImpl : Characters
+    {
+        public Characters this[[Optional] object Start, [Optional] object Length] => new CharactersImpl();
+        public Font Font { get; } = new FontImpl();
     }
 
     public class InteriorImpl : Interior

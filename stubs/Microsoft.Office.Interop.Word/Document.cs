@@ -31,6 +31,7 @@ namespace Microsoft.Office.Interop.Word
 
         public event ApplicationEvents2_DocumentBeforeSaveEventHandler DocumentBeforeSave;
 
+        public Microsoft.Office.Core.CommandBars CommandBars { get; } = new Microsoft.Office.Core.CommandBars();
         public Documents Documents => _documents;
         public Document ActiveDocument => _documents.Active ?? throw new COMException("No document is open.");
         public Selection Selection => _selection ?? (_selection = new SelectionImpl(_documents.Active ?? (DocumentImpl)_documents.Add()));
@@ -70,6 +71,7 @@ namespace Microsoft.Office.Interop.Word
     public class OptionsImpl : Options
     {
         public bool Pagination { get; set; } = true;
+        public bool ConfirmConversions { get; set; } = true;
     }
 
     public class DocumentsImpl : Documents
@@ -144,6 +146,7 @@ namespace Microsoft.Office.Interop.Word
         internal readonly List<FieldImpl> FieldList = new List<FieldImpl>();
         internal readonly Dictionary<string, RangeImpl> BookmarkList = new Dictionary<string, RangeImpl>();
         internal readonly List<TableImpl> TableList = new List<TableImpl>();
+        internal readonly List<InlineShapeImpl> PictureList = new List<InlineShapeImpl>();
         private readonly List<WeakReference> _ranges = new List<WeakReference>();
         private readonly WindowImpl _window = new WindowImpl();
 
@@ -189,6 +192,10 @@ namespace Microsoft.Office.Interop.Word
         {
             int lines = Text.ToString().Split('\r').Sum(p => Math.Max(1, (p.Length + 79) / 80)) + TableList.Sum(t => t.Cells.Count());
             return Math.Max(1, (lines + 49) / 50);
+        }
+
+        public void Unprotect([Optional] ref object Password)
+        {
         }
 
         public void Protect(WdProtectionType Type, [Optional] ref object NoReset, [Optional] ref object Password, [Optional] ref object UseIRM, [Optional] ref object EnforceStyleLock)
@@ -304,6 +311,9 @@ namespace Microsoft.Office.Interop.Word
         public Fields Fields => new FieldsImpl(Document, Start, End);
         public Tables Tables => new TablesImpl(Document, Start, End);
         public Font Font { get; } = new FontImpl();
+        public int Bold { get => Font.Bold; set => Font.Bold = value; }
+        public int Italic { get => Font.Italic; set => Font.Italic = value; }
+        public InlineShapes InlineShapes => new InlineShapesImpl(this);
         public Find Find => new FindImpl(this);
         public Words Words => new WordsImpl(this);
         public Cells Cells => new CellsImpl(Document.TableList.Where(InRange).SelectMany(t => t.Cells));
@@ -394,6 +404,41 @@ namespace Microsoft.Office.Interop.Word
         public IEnumerator GetEnumerator() => _words.GetEnumerator();
     }
 
+    /// <summary>A picture added at a place of the document: the file's bytes are kept, not written out.</summary>
+    public class InlineShapeImpl : InlineShape
+    {
+        internal InlineShapeImpl(RangeImpl range, byte[] data)
+        {
+            Range = range;
+            Data = data;
+        }
+
+        public Range Range { get; }
+        internal byte[] Data { get; }
+    }
+
+    public class InlineShapesImpl : InlineShapes
+    {
+        private readonly RangeImpl _range;
+
+        internal InlineShapesImpl(RangeImpl range)
+        {
+            _range = range;
+        }
+
+        private List<InlineShapeImpl> List => _range.Document.PictureList.Where(p => p.Range.Start >= _range.Start && p.Range.Start <= _range.End).ToList();
+        public int Count => List.Count;
+        public IEnumerator GetEnumerator() => List.GetEnumerator();
+
+        public InlineShape AddPicture(string FileName, [Optional] ref object LinkToFile, [Optional] ref object SaveWithDocument, [Optional] ref object Range)
+        {
+            var at = Range as RangeImpl ?? _range;
+            var picture = new InlineShapeImpl(at.Document.NewRange(at.Start, at.Start), File.ReadAllBytes(FileName));
+            at.Document.PictureList.Add(picture);
+            return picture;
+        }
+    }
+
     public class FontImpl : Font
     {
         public int Bold { get; set; }
@@ -401,6 +446,7 @@ namespace Microsoft.Office.Interop.Word
         public float Size { get; set; } = 12;
         public string Name { get; set; } = "Times New Roman";
         public WdColor Color { get; set; }
+        public Borders Borders { get; } = new BordersImpl();
     }
 
     public class ParagraphFormatImpl : ParagraphFormat
@@ -483,6 +529,8 @@ namespace Microsoft.Office.Interop.Word
 
         public string Name { get; }
         public Range Range => _document.BookmarkList[Name];
+        public int Start { get => _document.BookmarkList[Name].Start; set => _document.BookmarkList[Name].Start = value; }
+        public int End { get => _document.BookmarkList[Name].End; set => _document.BookmarkList[Name].End = value; }
         public void Select() => ((RangeImpl)Range).Select();
         public void Delete() => _document.BookmarkList.Remove(Name);
     }
@@ -690,6 +738,7 @@ namespace Microsoft.Office.Interop.Word
         private readonly Dictionary<WdBorderType, BorderImpl> _borders = new Dictionary<WdBorderType, BorderImpl>();
         public WdLineStyle OutsideLineStyle { get; set; }
         public WdLineStyle InsideLineStyle { get; set; }
+        public WdColor OutsideColor { get; set; }
 
         public Border Item(WdBorderType Index)
         {
@@ -807,6 +856,7 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public Range Range => Current;
+        public Bookmarks Bookmarks => new BookmarksImpl(Current.Document);
         public string Text { get => Current.Text; set => Current.Text = value; }
         public Find Find => new FindImpl(Current);
         public Fields Fields => Current.Fields;

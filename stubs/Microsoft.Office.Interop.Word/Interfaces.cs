@@ -6,9 +6,15 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Word
 {
-    [ComImport, Guid("319d6839-31ae-2ba5-cfd7-d7d14a6b08e8"), CoClass(typeof(ApplicationClass))]
-    public interface Application
+    [ComImport, Guid("56b062b2-fcf5-44a6-af09-b61ee0bc9a83")]
+    public interface _Application
     {
+        void Quit([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
+    }
+    [ComImport, Guid("319d6839-31ae-2ba5-cfd7-d7d14a6b08e8"), CoClass(typeof(ApplicationClass))]
+    public interface Application : _Application
+    {
+        Microsoft.Office.Core.CommandBars CommandBars { get; }
         Documents Documents { get; }
         Document ActiveDocument { get; }
         Selection Selection { get; }
@@ -20,7 +26,6 @@ namespace Microsoft.Office.Interop.Word
         string Version { get; }
         string Name { get; }
         void Activate();
-        void Quit([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
     }
     [ComImport, Guid("c9dbde4e-350f-04c4-bf58-b88b4094ef4a")]
     public interface Documents
@@ -48,6 +53,7 @@ namespace Microsoft.Office.Interop.Word
         void Activate();
         void Save();
         int ComputeStatistics(WdStatistic Statistic, [Optional] ref object IncludeFootnotesAndEndnotes);
+        void Unprotect([Optional] ref object Password);
         void Protect(WdProtectionType Type, [Optional] ref object NoReset, [Optional] ref object Password, [Optional] ref object UseIRM, [Optional] ref object EnforceStyleLock);
         void SaveAs([Optional] ref object FileName, [Optional] ref object FileFormat, [Optional] ref object LockComments, [Optional] ref object Password, [Optional] ref object AddToRecentFiles, [Optional] ref object WritePassword, [Optional] ref object ReadOnlyRecommended, [Optional] ref object EmbedTrueTypeFonts, [Optional] ref object SaveNativePictureFormat, [Optional] ref object SaveFormsData, [Optional] ref object SaveAsAOCELetter, [Optional] ref object Encoding, [Optional] ref object InsertLineBreaks, [Optional] ref object AllowSubstitutions, [Optional] ref object LineEnding, [Optional] ref object AddBiDiMarks);
         void SaveAs2([Optional] ref object FileName, [Optional] ref object FileFormat, [Optional] ref object LockComments, [Optional] ref object Password, [Optional] ref object AddToRecentFiles, [Optional] ref object WritePassword, [Optional] ref object ReadOnlyRecommended, [Optional] ref object EmbedTrueTypeFonts, [Optional] ref object SaveNativePictureFormat, [Optional] ref object SaveFormsData, [Optional] ref object SaveAsAOCELetter, [Optional] ref object Encoding, [Optional] ref object InsertLineBreaks, [Optional] ref object AllowSubstitutions, [Optional] ref object LineEnding, [Optional] ref object AddBiDiMarks, [Optional] ref object CompatibilityMode);
@@ -62,6 +68,9 @@ namespace Microsoft.Office.Interop.Word
         Fields Fields { get; }
         Tables Tables { get; }
         Font Font { get; }
+        int Bold { get; set; }
+        int Italic { get; set; }
+        InlineShapes InlineShapes { get; }
         Find Find { get; }
         Words Words { get; }
         Cells Cells { get; }
@@ -103,6 +112,8 @@ namespace Microsoft.Office.Interop.Word
     {
         string Name { get; }
         Range Range { get; }
+        int Start { get; set; }
+        int End { get; set; }
         void Select();
         void Delete();
     }
@@ -180,6 +191,7 @@ namespace Microsoft.Office.Interop.Word
     {
         WdLineStyle OutsideLineStyle { get; set; }
         WdLineStyle InsideLineStyle { get; set; }
+        WdColor OutsideColor { get; set; }
         Border Item(WdBorderType Index);
     }
     [ComImport, Guid("587801c6-b8a2-d36e-014b-a07103572987")]
@@ -195,6 +207,7 @@ namespace Microsoft.Office.Interop.Word
         float Size { get; set; }
         string Name { get; set; }
         WdColor Color { get; set; }
+        Borders Borders { get; }
     }
     [ComImport, Guid("79987828-d019-93f5-328f-bf14867a3509")]
     public interface ParagraphFormat
@@ -227,6 +240,7 @@ namespace Microsoft.Office.Interop.Word
     public interface Selection
     {
         Range Range { get; }
+        Bookmarks Bookmarks { get; }
         string Text { get; set; }
         Find Find { get; }
         Fields Fields { get; }
@@ -240,6 +254,17 @@ namespace Microsoft.Office.Interop.Word
         int HomeKey([Optional] ref object Unit, [Optional] ref object Extend);
         void InsertFile(string FileName, [Optional] ref object Range, [Optional] ref object ConfirmConversions, [Optional] ref object Link, [Optional] ref object Attachment);
         void WholeStory();
+    }
+    [ComImport, Guid("bb0acdc3-7b7e-4177-8d85-77d617cf3e73")]
+    public interface InlineShapes : System.Collections.IEnumerable
+    {
+        int Count { get; }
+        InlineShape AddPicture(string FileName, [Optional] ref object LinkToFile, [Optional] ref object SaveWithDocument, [Optional] ref object Range);
+    }
+    [ComImport, Guid("d60d6bf3-86f2-43f4-9f3e-a8347491fb55")]
+    public interface InlineShape
+    {
+        Range Range { get; }
     }
     [ComImport, Guid("0e302976-06da-ba60-729a-99ffdedba599")]
     public interface Window
@@ -256,6 +281,7 @@ namespace Microsoft.Office.Interop.Word
     public interface Options
     {
         bool Pagination { get; set; }
+        bool ConfirmConversions { get; set; }
     }
     [ComImport, Guid("000209FE-0000-0000-C000-000000000046")]
     public interface ApplicationEvents2_Event

@@ -1,7 +1,6 @@
 using System.Collections;
 using log4net;
 
-using OBVEVO.Reports.CS.ReportLib.Editors;
 
 
 namespace OBVEVO.Reports.CS.ReportLib

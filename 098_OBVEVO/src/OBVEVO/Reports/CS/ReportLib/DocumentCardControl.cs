@@ -148,7 +148,7 @@ namespace OBVEVO.Reports.CS.ReportLib
 
 			foreach (IElement elem in _document.GetElements())
 			{
-				if (elem.Kind != EElementKinds.INVISIBLE)
+				if (elem.Kind != ElementKind.INVISIBLE)
 				{
 					// The widget type is looked up by element name. It must be registered and
 					// derive from UserControl, or the cast throws.

@@ -6,6 +6,7 @@ namespace OBVEVO.Reports.CS.ReportLib
 	public enum ElementKind
 	{
 		AUTO,
-		USER
+		USER,
+		INVISIBLE
 	}
 }

@@ -1,5 +1,4 @@
 using System;
-using OBVEVO.Reports.CS.ReportLib.Editors;
 using log4net;
 using System.Threading;
 using System.Windows.Forms;
@@ -77,7 +76,7 @@ namespace OBVEVO.Reports.CS.ReportLib
 			// split into visible and invisible elements
 			foreach (IElement e in _document.GetElements())
 			{
-				if (e.Kind == EElementKinds.INVISIBLE)
+				if (e.Kind == ElementKind.INVISIBLE)
 				{
 					_invisibleElements.Add(e);
 					((Element)e)._controller = this;

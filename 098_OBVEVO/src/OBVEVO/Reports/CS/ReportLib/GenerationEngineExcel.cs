@@ -1,5 +1,4 @@
 using log4net;
-using OBVEVO.Reports.CS.ReportLib.Editors;
 using System;
 
 namespace OBVEVO.Reports.CS.ReportLib

@@ -35,9 +35,9 @@ namespace OBVEVO.Reports.CS.ReportLib
                 {
                     if (_excelApp == null)
                     {
-                        // Excel is created through its COM class ID instead of a ProgID, and the
-                        // instance is cached so that every later call reuses the same process.
-                        _excelApp = (Excel.Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("00024500-0000-0000-C000-000000000046")));
+                        // Excel is created through its ProgID, and the instance is cached so that
+                        // every later call reuses the same process.
+                        _excelApp = (Excel.Application)Microsoft.VisualBasic.Interaction.CreateObject("Excel.Application");
                     }
 
                     return _excelApp;

@@ -35,9 +35,9 @@ namespace OBVEVO.Reports.CS.ReportLib
             try
             {
                 _log.Debug("Activating new MS Word instance...");
-                // The instance is created from the Word.Application CLSID, so a new process starts
-                // each time rather than attaching to a running one.
-                _wordApp = (Wrd.Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+                // CreateObject starts a new Word instance each time rather than attaching to a
+                // running one.
+                _wordApp = (Wrd.Application)Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
                 if (flgInit)
                 {
                     // Pagination and screen updating are turned off for faster filling;

@@ -144,7 +144,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
         {
             Action result = null;
             FieldInfo[] fileds = type.GetFields(BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance);
-            foreach (Attribute customAttr in type.GetCustomAttributes(typeof(Action), true))
+            foreach (System.Attribute customAttr in type.GetCustomAttributes(typeof(Action), true))
             {
                 if (customAttr is Action)
                 {

@@ -5,8 +5,8 @@ using log4net;
 
 using System.Windows.Forms;
 
-using Office;
-using Word;
+using Microsoft.Office.Core;
+using Word = Microsoft.Office.Interop.Word;
 
 namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
 {

@@ -1,6 +1,7 @@
-using Office;
+using Microsoft.Office.Core;
 using System;
 using System.Reflection;
+using Word = Microsoft.Office.Interop.Word;
 
 namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
 {

@@ -1,4 +1,4 @@
-using Office;
+using Microsoft.Office.Core;
 using System;
 using System.Collections;
 using System.Reflection;

@@ -27,8 +27,8 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
 
             try
             {
-                // Starts a new hidden Word through the Word.Application COM class id.
-                application = (Word.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+                // Starts a new hidden Word through the Word.Application ProgID.
+                application = (Word.Application)Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
                 application.Visible = false;
 
                 if (OfficeUtils.CheckOfficeVersionUsingCom(application))
@@ -129,7 +129,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
                 }
                 application =
                     (Word.Application)
-                        Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+                        Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
                 application.Visible = false;
 
                 if (checkIsCancel == null)

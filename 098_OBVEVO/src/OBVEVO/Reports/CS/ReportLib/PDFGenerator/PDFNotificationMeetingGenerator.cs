@@ -81,7 +81,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
             var tmpImagePath = DocumentName;
             try
             {
-                application = (Word.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+                application = (Word.Application)Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
                 application.Visible = false;
 
                 if (OfficeUtils.CheckOfficeVersionUsingCom(application))
