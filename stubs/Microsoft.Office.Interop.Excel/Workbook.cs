@@ -2,7 +2,7 @@
 // interop assembly (Microsoft.Office.Interop.Excel). It lets the callers run: a workbook is kept in
 // memory as its worksheets' cell values; SaveAs writes them to the file the code names as an .xlsx
 // package (DocumentFormat.OpenXml: numbers as numbers, everything else as text), and
-// Workbooks.Open reads such a package back. Formats, borders, fonts, widths and merges are kept
+// Workbooks.Open reads such a package back, or the tables of an HTML page into one sheet. Formats, borders, fonts, widths and merges are kept
 // as set but not written. CreateObject("Excel.Application") finds ApplicationClass through its ProgId.
 using System;
 using System.Collections;
@@ -359,8 +359,45 @@ namespace Microsoft.Office.Interop.Excel
     /// <summary>Reads and writes a workbook's cell values (and defined names) as an .xlsx package.</summary>
     internal static class XlsxFile
     {
+        private static bool IsPackage(string path)
+        {
+            using (var stream = File.OpenRead(path))
+            {
+                return stream.ReadByte() == 'P' && stream.ReadByte() == 'K';
+            }
+        }
+
+        /// <summary>Opens an HTML page as Excel does: the rows of its tables become the rows of one sheet, one cell per td/th (numbers as numbers).</summary>
+        private static void ReadHtml(WorkbookClass workbook, string path)
+        {
+            var html = new HtmlAgilityPack.HtmlDocument();
+            html.Load(path, System.Text.Encoding.UTF8, true);
+            var sheet = new WorksheetImpl(workbook, Path.GetFileNameWithoutExtension(path));
+            int row = 0;
+            foreach (var tr in html.DocumentNode.Descendants("tr"))
+            {
+                row++;
+                int column = 0;
+                foreach (var td in tr.Elements("td").Concat(tr.Elements("th")))
+                {
+                    column++;
+                    string text = Regex.Replace(HtmlAgilityPack.HtmlEntity.DeEntitize(td.InnerText), "\\s+", " ").Trim();
+                    if (text.Length > 0)
+                        sheet.Values[(row, column)] = double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, out var number) ? (object)number : text;
+                    int span = td.GetAttributeValue("colspan", 1);
+                    column += Math.Max(0, span - 1);
+                }
+            }
+            workbook.SheetList.Add(sheet);
+        }
+
         internal static void Read(WorkbookClass workbook, string path)
         {
+            if (!IsPackage(path))
+            {
+                ReadHtml(workbook, path);
+                return;
+            }
             using (var package = SpreadsheetDocument.Open(path, false))
             {
                 var part = package.WorkbookPart;

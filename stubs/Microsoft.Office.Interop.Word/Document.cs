@@ -2,11 +2,11 @@
 // interop assembly (Microsoft.Office.Interop.Word). It lets the callers run: a document is kept in
 // memory as its text (paragraphs end in '\r', as in Word), its fields (code and result), bookmarks
 // and tables (cell texts). SaveAs writes it to the file the code names as a .docx package
-// (DocumentFormat.OpenXml), as plain text for wdFormatText, and as simple HTML for the HTML
-// formats; there is no PDF writer here, so wdFormatPDF writes the .docx package under the PDF name.
-// Documents.Open reads back such a package (text, fields, bookmarks, tables); a file in another
-// format opens as an empty document. Window, view, options, fonts and borders are kept but not
-// rendered. CreateObject("Word.Application") finds ApplicationClass through its ProgId.
+// (DocumentFormat.OpenXml), as plain text for wdFormatText, as simple HTML for the HTML formats
+// and as a PDF for wdFormatPDF (PdfFile.cs).
+// Documents.Open and InsertFile read back such a package (text, fields, bookmarks, tables) or an
+// HTML page (HtmlFile.cs); a file in another format opens as an empty document. Window, view,
+// options, fonts, borders and pictures (InlineShapes) are kept but not rendered. CreateObject("Word.Application") finds ApplicationClass through its ProgId.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -353,7 +353,18 @@ namespace Microsoft.Office.Interop.Word
         {
             var source = new DocumentImpl(Document.App);
             DocxFile.Read(source, FileName);
+            int start = Start;
             Text = source.Text.ToString();
+            foreach (var table in source.TableList)
+            {
+                var copy = new TableImpl(Document, start + table.Anchor, 0, 0);
+                foreach (var row in table.RowList)
+                {
+                    copy.AddRow(copy.RowList.Count, row.Count);
+                    for (int c = 0; c < row.Count; c++) copy.RowList.Last()[c].Text = row[c].Text;
+                }
+                Document.TableList.Insert(Document.TableList.Count(t => t.Anchor <= copy.Anchor), copy);
+            }
         }
 
         public void InsertBreak([Optional] ref object Type)

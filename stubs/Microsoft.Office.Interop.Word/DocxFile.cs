@@ -14,7 +14,7 @@ namespace Microsoft.Office.Interop.Word
 {
     internal static class DocxFile
     {
-        /// <summary>Reads a .docx/.dotx package into the document; a file in another format gives an empty document.</summary>
+        /// <summary>Reads a .docx/.dotx package or an HTML page into the document; a file in another format gives an empty document.</summary>
         internal static void Read(DocumentImpl document, string path)
         {
             var head = new byte[2];
@@ -22,8 +22,16 @@ namespace Microsoft.Office.Interop.Word
             {
                 if (stream.Read(head, 0, 2) < 2 || head[0] != 'P' || head[1] != 'K')
                 {
-                    return;
+                    head = null;
                 }
+            }
+            if (head == null)
+            {
+                if (HtmlFile.IsHtml(path))
+                {
+                    HtmlFile.Read(document, path);
+                }
+                return;
             }
             using (var package = WordprocessingDocument.Open(path, false))
             {
@@ -150,6 +158,11 @@ namespace Microsoft.Office.Interop.Word
                 File.WriteAllText(path, PlainText(document).Replace("\r", Environment.NewLine), Encoding.UTF8);
                 return;
             }
+            if (format == WdSaveFormat.wdFormatPDF)
+            {
+                PdfFile.Write(document, path);
+                return;
+            }
             if (format == WdSaveFormat.wdFormatHTML || format == WdSaveFormat.wdFormatFilteredHTML)
             {
                 File.WriteAllText(path, Html(document), Encoding.UTF8);
@@ -238,7 +251,7 @@ namespace Microsoft.Office.Interop.Word
                     }
                     if (i == end) break;
                     int next = i;
-                    while (next < end && !document.FieldList.Any(f => f.ResultRange.Start == next + 1 || f.ResultRange.End == next + 1) && !bookmarks.Any(b => b.Range.Start == next + 1 || b.Range.End == next + 1)) next++;
+                    while (next + 1 < end && !document.FieldList.Any(f => f.ResultRange.Start == next + 1 || f.ResultRange.End == next + 1) && !bookmarks.Any(b => b.Range.Start == next + 1 || b.Range.End == next + 1)) next++;
                     target.Append(Run(text.Substring(i, next - i + 1)));
                     i = next;
                 }

@@ -195,7 +195,7 @@ namespace OBVEVO.Reports.CS.ReportLib
 
 				// освободим COM-ссылку на имя сразу после использования
 				// http://support.microsoft.com/default.aspx?scid=kb;EN-US;Q230464
-				Marshal.ReleaseComObject(_name);
+				if (Marshal.IsComObject(_name)) Marshal.ReleaseComObject(_name);
 				_name = null;
 			}
 
@@ -274,7 +274,7 @@ namespace OBVEVO.Reports.CS.ReportLib
 				{
 					// Keys are copied first because assigning into the Hashtable while enumerating
 					// its keys would invalidate the enumerator.
-					Marshal.ReleaseComObject(_cells[s]);
+					if (Marshal.IsComObject(_cells[s])) Marshal.ReleaseComObject(_cells[s]);
 					_cells[s] = null;
 				}
 			}
@@ -282,7 +282,7 @@ namespace OBVEVO.Reports.CS.ReportLib
 			//потом, удалим ссылки на книгу
 			if (_excelBook != null)
 			{
-				Marshal.ReleaseComObject(_excelBook);
+				if (Marshal.IsComObject(_excelBook)) Marshal.ReleaseComObject(_excelBook);
 				_excelBook = null;
 			}
 
@@ -290,7 +290,7 @@ namespace OBVEVO.Reports.CS.ReportLib
             if (_excelApp != null)
 			{
 				// The application is released last, after the objects obtained through it.
-				Marshal.ReleaseComObject(_excelApp);
+				if (Marshal.IsComObject(_excelApp)) Marshal.ReleaseComObject(_excelApp);
 				_excelApp = null;
 			}
 

@@ -404,7 +404,7 @@ namespace OBVEVO.Reports.CS.ReportLib
                 // process from being left running.
                 _excelApp.Quit();
                 // Освобождаем память используемую COM-объектом
-                Marshal.ReleaseComObject(_excelApp);
+                if (Marshal.IsComObject(_excelApp)) Marshal.ReleaseComObject(_excelApp);
                 GC.Collect();
             }
         }

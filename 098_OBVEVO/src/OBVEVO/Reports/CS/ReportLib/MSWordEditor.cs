@@ -225,7 +225,7 @@ namespace OBVEVO.Reports.CS.ReportLib
             if (_wordDoc != null)
             {
                 // Only the COM references are released here; the document and Word stay open.
-                Marshal.ReleaseComObject(_wordDoc);
+                if (Marshal.IsComObject(_wordDoc)) Marshal.ReleaseComObject(_wordDoc);
                 _wordDoc = null;
             }
         }
@@ -234,7 +234,7 @@ namespace OBVEVO.Reports.CS.ReportLib
         {
             if (_wordApp != null)
             {
-                Marshal.ReleaseComObject(_wordApp);
+                if (Marshal.IsComObject(_wordApp)) Marshal.ReleaseComObject(_wordApp);
                 _wordApp = null;
             }
         }
@@ -246,7 +246,7 @@ namespace OBVEVO.Reports.CS.ReportLib
                 // The document is closed with default arguments, but the Application reference is
                 // kept so later LoadDoc calls reuse the same Word instance.
                 _wordDoc.Close(Type.Missing, Type.Missing, Type.Missing);
-                Marshal.ReleaseComObject(_wordDoc);
+                if (Marshal.IsComObject(_wordDoc)) Marshal.ReleaseComObject(_wordDoc);
                 _wordDoc = null;
             }
         }

@@ -37,7 +37,7 @@ namespace OBVEVO.Reports.CS.UtilsReportAU
             finally
             {
                 ((Word._Application)app).Quit();
-                Marshal.ReleaseComObject(app);
+                if (Marshal.IsComObject(app)) Marshal.ReleaseComObject(app);
             }
         }
     }

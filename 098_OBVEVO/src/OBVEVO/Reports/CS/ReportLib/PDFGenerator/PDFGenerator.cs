@@ -58,8 +58,8 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
                 if (application != null && document != null)
                 {
                     application.Quit();
-                    Marshal.ReleaseComObject((object)document);
-                    Marshal.ReleaseComObject((object)application);
+                    if (Marshal.IsComObject((object)document)) Marshal.ReleaseComObject((object)document);
+                    if (Marshal.IsComObject((object)application)) Marshal.ReleaseComObject((object)application);
                 }
 
                 document = null;
@@ -108,7 +108,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
             {
                 if (document != null)
                 {
-                    Marshal.ReleaseComObject((object)document);
+                    if (Marshal.IsComObject((object)document)) Marshal.ReleaseComObject((object)document);
                 }
             }
         }
@@ -172,7 +172,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
                 {
                     // The shared Word is always quit here, even after cancel or a failure.
                     application.Quit();
-                    Marshal.ReleaseComObject((object)application);
+                    if (Marshal.IsComObject((object)application)) Marshal.ReleaseComObject((object)application);
                 }
                 application = null;
             }
@@ -211,7 +211,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
             {
                 if (document != null)
                 {
-                    Marshal.ReleaseComObject((object)document);
+                    if (Marshal.IsComObject((object)document)) Marshal.ReleaseComObject((object)document);
                 }
 
                 document = null;
