@@ -16,7 +16,7 @@ namespace OBVEVO.Common.CS.Reports
 		const double pageWidth  =  738;
 		[ElementAttribute("orientation", "landscape")]
 		internal Attribute orientation;
-		public EGrid(): base("grid", ElementKind.Anonymous, "Список объектов из грида")
+		public EGrid(): base("grid", ElementKind.INVISIBLE, "Список объектов из грида")
 		{
 		}
 		protected override void _Eval(object context)

@@ -34,10 +34,6 @@ namespace OBVEVO.Common.CS.Sys
 
    }
 
-  /// <summary>
-  /// Passes state changes of a process through ThreadProcEventArgs.
-  /// </summary>
-  public delegate void ChangeEventHandler(object sender, ThreadProcEventArgs args);
 
   
 

@@ -170,7 +170,7 @@ namespace OBVEVO.Common.CS.USettings
 		{
 			this.columns = new ArrayList();
 
-			DataRow[] rs = this.columnTable.Select("key_grid='" + this.Key.Replace("'", "''") + "'");
+			System.Data.DataRow[] rs = this.columnTable.Select("key_grid='" + this.Key.Replace("'", "''") + "'");
 			if (rs == null) return;
 			
 			foreach (DSSettings.DColumnSettingsRow row in rs)
@@ -186,7 +186,7 @@ namespace OBVEVO.Common.CS.USettings
 		{
 			if (this.columns == null) this.LoadColumns();
 
-			ColumnSettings Cim = ColumnSettings.New((DSSettings) this.dataRow.Table.DataSet, name, this.Key);
+			ColumnSettings Cim = ColumnSettings.Create((DSSettings) this.dataRow.Table.DataSet, name, this.Key);
 			this.columns.Add(Cim);
 			return Cim;
 		}
@@ -194,7 +194,7 @@ namespace OBVEVO.Common.CS.USettings
 		public ColumnSettings GetColumnSettings(String name)
 		{
 			// Returns a fresh wrapper on each call, or null when the field is not in this layout.
-			DataRow[] rs = columnTable.Select("field='" + name.Replace("'", "''") + "' and key_grid='" + this.Key.Replace("'", "''") + "'");
+			System.Data.DataRow[] rs = columnTable.Select("field='" + name.Replace("'", "''") + "' and key_grid='" + this.Key.Replace("'", "''") + "'");
 			if (rs.Length > 0) return new ColumnSettings(rs[0] as DSSettings.DColumnSettingsRow);
 
 			return null;

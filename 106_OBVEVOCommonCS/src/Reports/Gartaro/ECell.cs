@@ -18,7 +18,7 @@ namespace OBVEVO.Common.CS.Reports.Gartaro
 			/// The element is named "type". The data goes into a child EData element.
 			/// </summary>
 			public ECell(string type, string data)
-				:base("type", ElementKind.Anonymous, "")
+				:base("type", ElementKind.INVISIBLE, "")
 			{
 				this.typeName = type;
 				this.dataValue = data;

@@ -20,7 +20,7 @@ namespace OBVEVO.Common.CS.Reports.Gartaro
 			internal Attribute title;
 
 			public EColumn(Xceed.Grid.Column col, double iwidth)
-				:base("column", ElementKind.Anonymous, "Описание колонки")
+				:base("column", ElementKind.INVISIBLE, "Описание колонки")
 			{
 				this.col = col;
 				width.Value = iwidth.ToString();

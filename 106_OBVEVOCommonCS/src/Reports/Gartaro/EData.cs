@@ -14,7 +14,7 @@ namespace OBVEVO.Common.CS.Reports.Gartaro
 			internal Attribute data;
 
 			public EData(string data)
-				:base("data", ElementKind.Anonymous, "")
+				:base("data", ElementKind.INVISIBLE, "")
 			{
 				this.dataValue = data;
 			}

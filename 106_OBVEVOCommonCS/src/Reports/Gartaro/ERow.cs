@@ -18,7 +18,7 @@ namespace OBVEVO.Common.CS.Reports.Gartaro
 			internal Attribute groupHeader;
 
 			public ERow(Xceed.Grid.DataRow row)
-				:base("row", ElementKind.Anonymous, "Данные строки")
+				:base("row", ElementKind.INVISIBLE, "Данные строки")
 			{
 				this.row = row;
 			}
@@ -27,7 +27,7 @@ namespace OBVEVO.Common.CS.Reports.Gartaro
 			/// A group header row carries no grid row, so _Eval adds no cells for it.
 			/// </summary>
 			public ERow(string header)
-				:base("row", ElementKind.Anonymous, "Данные строки")
+				:base("row", ElementKind.INVISIBLE, "Данные строки")
 			{
 				isGrouped.Value = "1";
 				groupHeader.Value = header;
