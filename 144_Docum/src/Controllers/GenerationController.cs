@@ -11,7 +11,7 @@ using DocumentFormat.OpenXml;
 using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Wordprocessing;
 using Docum.Extensions;
-using Docum.Models;
+using OBVEVO.Reports.CS.ReportLib.Model;
 using log4net;
 using OpenXmlPowerTools;
 using OBVEVO.Data.DocumentDS;

@@ -59,13 +59,13 @@ namespace Docum.Extensions
                         tableCell.TableCellProperties.HorizontalMerge = new HorizontalMerge() { Val = MergedCellValues.Restart };
                         mergedAllCells = true;
                     }
-                    // Restart opens a vertical merge and Next continues the one from the row
+                    // Start opens a vertical merge and Continue extends the one from the row
                     // above. Any other type leaves the cell out of vertical merging.
-                    if (cell.MergeType == Office.CellRowMergeType.Restart)
+                    if (cell.MergeType == Office.CellRowMergeType.Start)
                     {
                         tableCell.TableCellProperties.VerticalMerge = new VerticalMerge() { Val = MergedCellValues.Restart };
                     }
-                    else if (cell.MergeType == Office.CellRowMergeType.Next)
+                    else if (cell.MergeType == Office.CellRowMergeType.Continue)
                     {
                         tableCell.TableCellProperties.VerticalMerge = new VerticalMerge() { Val = MergedCellValues.Continue };
                     }

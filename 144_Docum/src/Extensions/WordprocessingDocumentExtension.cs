@@ -1,4 +1,4 @@
-using Docum.Models;
+using OBVEVO.Reports.CS.ReportLib.Model;
 using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Wordprocessing;
 using System.Collections.Generic;

@@ -6,7 +6,7 @@ using System.Linq;
 namespace OBVEVO.Reports.CS.ReportLib.Model
 {
     //параметр, относящийся к документу (например LORDATEC)
-    class DocumentParam
+    public class DocumentParam
     {
         public const string PAU_PREFIX = "LORDATEC";
 
