@@ -521,7 +521,7 @@ namespace Microsoft.Office.Interop.Word
         public Field Add(Range Range, [Optional] ref object Type, [Optional] ref object Text, [Optional] ref object PreserveFormatting)
         {
             var range = (RangeImpl)Range;
-            string code = Text as string ?? (Type is Missing || Type == null ? "" : "MERGEFIELD");
+            string code = (Type is WdFieldType type && type == WdFieldType.wdFieldMergeField ? "MERGEFIELD " : "") + (Text as string ?? "");
             var field = new FieldImpl(_document, code, _document.NewRange(range.Start, range.End));
             _document.FieldList.Add(field);
             return field;

@@ -149,10 +149,8 @@ namespace OBVEVO.Reports.CS.ReportLib
                 ref MISSING, ref MISSING, ref MISSING, ref MISSING, ref MISSING);
             if (onsave != null)
             {
-                // ComAwareEventInfo is needed because Word application events cannot be hooked
-                // through a plain .NET event on the interop object.
-                ComAwareEventInfo ev = new ComAwareEventInfo(typeof(Wrd.ApplicationEvents2_Event), "DocumentBeforeSave");
-                ev.AddEventHandler(_wordApp, onsave);
+                // Word's application events are reached through its event interface.
+                ((Wrd.ApplicationEvents2_Event)_wordApp).DocumentBeforeSave += onsave;
             }
             _wordDoc.ActiveWindow.View.Type = Wrd.WdViewType.wdPrintView;
             _wordApp.Visible = true;

@@ -46,6 +46,19 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
 
     public System.Collections.ArrayList ToolBarActions;
 
+    /// <summary>
+    /// The add-in's controller for one Word: its buttons and toggle groups start empty, and the
+    /// toolbar's clicks and combo box changes come to BtnClick and btnComboBoxChange.
+    /// </summary>
+    protected BaseWordController(Word.Application word)
+    {
+      this._word = word;
+      this.Buttons = new System.Collections.Hashtable();
+      this.CheckedGroups = new System.Collections.Hashtable();
+      this.Click = new _CommandBarButtonEvents_ClickEventHandler(this.BtnClick);
+      this.Change = new _CommandBarComboBoxEvents_ChangeEventHandler(this.btnComboBoxChange);
+    }
+
     protected abstract System.Collections.ArrayList ValidFields();
 
     public abstract void Loading();

@@ -88,10 +88,8 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
                         }
                         commandBarButton.OnAction = PluginConfig.TheInstance.OnAction;
                         commandBarButton.BeginGroup = action.BeginGroup;
-                        /*ComAwareEventInfo оборачивает событие Click для использования с СОМ объектом*/
-                        ComAwareEventInfo supportEvent = new ComAwareEventInfo(typeof(_CommandBarButtonEvents_Event), "Click");
-                        //обработчик контроллера подписывается на нажатие кнопки
-                        supportEvent.AddEventHandler(commandBarButton, m_Controller.Click);
+                        //обработчик контроллера подписывается на нажатие кнопки через интерфейс событий кнопки
+                        ((_CommandBarButtonEvents_Event)commandBarButton).Click += m_Controller.Click;
                         //кнопка добавляется в таблицу кнопок, если её там ещё нет
                         if (!buttons.ContainsKey(action.Command))
                             buttons.Add(action.Command, commandBarButton);
@@ -112,7 +110,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
                         }
                         button.OnAction = PluginConfig.TheInstance.OnAction;
                         button.BeginGroup = action.BeginGroup;
-                        new ComAwareEventInfo(typeof(_CommandBarButtonEvents_Event), "Click").AddEventHandler(button, m_Controller.Click);
+                        ((_CommandBarButtonEvents_Event)button).Click += m_Controller.Click;
                         if (!buttons.ContainsKey(action.Command))
                             buttons.Add(action.Command, button);
                         break;
@@ -128,7 +126,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
                         defaultButton.Caption = action.Title;
                         defaultButton.OnAction = PluginConfig.TheInstance.OnAction;
                         defaultButton.BeginGroup = action.BeginGroup;
-                        new ComAwareEventInfo(typeof(_CommandBarButtonEvents_Event), "Click").AddEventHandler(defaultButton, m_Controller.Click);
+                        ((_CommandBarButtonEvents_Event)defaultButton).Click += m_Controller.Click;
                         if (!buttons.ContainsKey(action.Command))
                             buttons.Add(action.Command, defaultButton);
                         break;
@@ -148,7 +146,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
                         commandBarComboBox.Style = MsoComboStyle.msoComboLabel;
                         commandBarComboBox.Tag = action.Command;
                         commandBarComboBox.BeginGroup = action.BeginGroup;
-                        new ComAwareEventInfo(typeof(_CommandBarComboBoxEvents_Event), "Change").AddEventHandler(commandBarComboBox, m_Controller.Change);
+                        ((_CommandBarComboBoxEvents_Event)commandBarComboBox).Change += m_Controller.Change;
                         // The drop-down list is 150 wide while the box itself is 250.
                         commandBarComboBox.DropDownWidth = 150;
                         commandBarComboBox.Width = 250;
@@ -203,7 +201,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
                         }
                         commandBarButton.OnAction = PluginConfig.TheInstance.OnAction;
                         commandBarButton.BeginGroup = action.BeginGroup;
-                        new ComAwareEventInfo(typeof(_CommandBarButtonEvents_Event), "Click").AddEventHandler(commandBarButton, m_Controller.Click);
+                        ((_CommandBarButtonEvents_Event)commandBarButton).Click += m_Controller.Click;
                         if (!buttons.ContainsKey(action.Command))
                             buttons.Add(action.Command, commandBarButton);
                         break;
@@ -225,7 +223,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
                         }
                         button.OnAction = PluginConfig.TheInstance.OnAction;
                         button.BeginGroup = action.BeginGroup;
-                        new ComAwareEventInfo(typeof(_CommandBarButtonEvents_Event), "Click").AddEventHandler(button, m_Controller.Click);
+                        ((_CommandBarButtonEvents_Event)button).Click += m_Controller.Click;
                         if (!buttons.ContainsKey(action.Command))
                             buttons.Add(action.Command, button);
                         break;
@@ -241,7 +239,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
                         defaultButton.Caption = action.Title;
                         defaultButton.OnAction = PluginConfig.TheInstance.OnAction;
                         defaultButton.BeginGroup = action.BeginGroup;
-                        new ComAwareEventInfo(typeof(_CommandBarButtonEvents_Event), "Click").AddEventHandler(defaultButton, m_Controller.Click);
+                        ((_CommandBarButtonEvents_Event)defaultButton).Click += m_Controller.Click;
                         if (!buttons.ContainsKey(action.Command))
                             buttons.Add(action.Command, defaultButton);
                         break;
@@ -261,7 +259,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
                         // Unlike the top-level branch, the combo caption is set here.
                         comboBox.Caption = action.Title;
                         comboBox.BeginGroup = action.BeginGroup;
-                        new ComAwareEventInfo(typeof(_CommandBarComboBoxEvents_Event), "Change").AddEventHandler(comboBox, m_Controller.Change);
+                        ((_CommandBarComboBoxEvents_Event)comboBox).Change += m_Controller.Change;
                         comboBox.DropDownWidth = 150;
                         comboBox.Width = 250;
                         break;
@@ -277,7 +275,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
                         checkedButton.Caption = action.Title;
                         checkedButton.OnAction = PluginConfig.TheInstance.OnAction;
                         checkedButton.BeginGroup = action.BeginGroup;
-                        new ComAwareEventInfo(typeof(_CommandBarButtonEvents_Event), "Click").AddEventHandler(checkedButton, m_Controller.Click);
+                        ((_CommandBarButtonEvents_Event)checkedButton).Click += m_Controller.Click;
                         if (!buttons.ContainsKey(action.Command))
                             buttons.Add(action.Command, checkedButton);
                         break;
