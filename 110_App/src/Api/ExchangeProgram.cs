@@ -188,7 +188,7 @@ namespace Api
             ApplyConnectionSettings(transferSettings);
             // The log file in the data root is deleted at start; if the delete fails because
             // another process holds it, the run stops with an error but the exit code stays Ok.
-            if (IsLockError(AppConfig.Instance.DataRootFolder))
+            if (IsLockError(AppConfig.Instance().DataRootFolder))
             {
                 WriteErrorWithTime(StringTable.E());
                 return;
@@ -338,31 +338,31 @@ namespace Api
             // are ignored even if they are present.
             if (!string.IsNullOrEmpty(settings.InputFile))
             {
-                AppConfig.Instance.DatabasePath = settings.InputFile;
-                AppConfig.Instance.DbType = StringTable.H();
+                AppConfig.Instance().DatabasePath = settings.InputFile;
+                AppConfig.Instance().DbType = StringTable.H();
             }
             else if (IsDataExists(settings))
             {
                 // Only reached when IsDataExists is true, and ArgsValidation has then required
                 // every field including IsActive, so .Value does not throw.
-                AppConfig.Instance.DbServer = settings.Organisation;
+                AppConfig.Instance().DbServer = settings.Organisation;
                 // The port is passed as the AccessMode integer converted to text.
-                AppConfig.Instance.DbPort = settings.AccessMode.ToString();
-                AppConfig.Instance.DbName = settings.Department;
-                AppConfig.Instance.DbUser = settings.Region;
-                AppConfig.Instance.DbPassword = settings.Directory;
-                AppConfig.Instance.UseSsl = settings.IsActive.Value;
-                AppConfig.Instance.DbType = StringTable.h();
+                AppConfig.Instance().DbPort = settings.AccessMode.ToString();
+                AppConfig.Instance().DbName = settings.Department;
+                AppConfig.Instance().DbUser = settings.Region;
+                AppConfig.Instance().DbPassword = settings.Directory;
+                AppConfig.Instance().UseSsl = settings.IsActive.Value;
+                AppConfig.Instance().DbType = StringTable.h();
             }
             // DataRootFolder must be set before IsLockError, which looks for its log file there.
             if (!string.IsNullOrEmpty(settings.Procedure))
             {
-                AppConfig.Instance.DataRootFolder = settings.Procedure;
+                AppConfig.Instance().DataRootFolder = settings.Procedure;
             }
             // Empty or absent values leave the existing application setting unchanged.
             if (!string.IsNullOrEmpty(settings.Login))
             {
-                AppConfig.Instance.SupportPhone = settings.Login;
+                AppConfig.Instance().SupportPhone = settings.Login;
             }
         }
 
@@ -373,11 +373,11 @@ namespace Api
         {
             // DbType was set by ApplyConnectionSettings, or keeps its configured value if neither
             // branch ran.
-            if (AppConfig.Instance.DbType == StringTable.h())
+            if (AppConfig.Instance().DbType == StringTable.h())
             {
-                AppConfig.Instance.SignerFooterText = StringTable.I();
+                AppConfig.Instance().SignerFooterText = StringTable.I();
             }
-            else if (AppConfig.Instance.DbType == StringTable.H() && AppConfig.Instance.IsReplicaEnabled)
+            else if (AppConfig.Instance().DbType == StringTable.H() && AppConfig.Instance().IsReplicaEnabled)
             {
                 // The file database type is rejected when replication is enabled, before any
                 // connection attempt.
@@ -580,8 +580,8 @@ namespace Api
         /// </summary>
         static void TraceSolverMessages(object name)
         {
-            // Runs on a background thread. Reading stdin until the exact cancel phrase, it ends
-            // quietly at end of input or when the thread is aborted.
+            // Runs on a background thread. Reading stdin until the exact line "cancel", which the
+            // desktop program writes, it ends quietly at end of input or when the thread is aborted.
             string consoleInput = string.Empty;
             // The wait for readiness matters: the cancel phrase may arrive before StartSync, and
             // solver is only usable after the event is set.
@@ -598,7 +598,7 @@ namespace Api
                         return;
                     }
                 }
-                while (consoleInput != "Отмена!Отмена!Отмена!");
+                while (consoleInput != "cancel");
                 // ждем готовности менеджера обмена принять отмену
                 if (WaitHandle.WaitAny(new WaitHandle[] { watiCancelInputEvent }) == 0)
                 {
