@@ -5,7 +5,7 @@ namespace GALRIRIX.Interop.Application1C.Interfaces
 	/// <summary>
 	/// Summary description for IAccount.
 	/// </summary>
-	public interface IAccount
+	public interface IAccount : IBaseObject
 	{
 		// methods 
 		bool		SelectAccounts();

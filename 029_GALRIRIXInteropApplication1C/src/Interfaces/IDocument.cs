@@ -5,7 +5,7 @@ namespace GALRIRIX.Interop.Application1C.Interfaces
 	/// <summary>
 	/// Summary description for IDocument.
 	/// </summary>
-	public interface IDocument
+	public interface IDocument : IBaseObject
 	{
 		/// <summary>
 		/// Document number and date are read and written.

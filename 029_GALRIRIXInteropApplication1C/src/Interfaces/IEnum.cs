@@ -3,7 +3,7 @@ namespace GALRIRIX.Interop.Application1C.Interfaces
 	/// <summary>
 	/// Count and Number return double, not int.
 	/// </summary>
-	public interface IEnum
+	public interface IEnum : IBaseObject, IUpdate
 	{
 		object	GetAttrib		(string name);
 		double	Count			();

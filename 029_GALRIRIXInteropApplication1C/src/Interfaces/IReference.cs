@@ -5,7 +5,7 @@ namespace GALRIRIX.Interop.Application1C.Interfaces
 	/// <summary>
 	/// Summary description for IReference.
 	/// </summary>
-	public interface IReference
+	public interface IReference : IBaseObject, IUpdate
 	{
 		string			Code
 		{

@@ -3,7 +3,7 @@ namespace GALRIRIX.Interop.Application1C.Interfaces
 	/// <summary>
 	/// Subconto value with code and description.
 	/// </summary>
-	public interface ISubconto
+	public interface ISubconto : IBaseObject
 	{
 		string Description
 		{

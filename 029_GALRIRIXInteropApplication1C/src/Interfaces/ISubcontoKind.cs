@@ -3,7 +3,7 @@ namespace GALRIRIX.Interop.Application1C.Interfaces
 	/// <summary>
 	/// Subconto kind.
 	/// </summary>
-	public interface ISubcontoKind
+	public interface ISubcontoKind : IBaseObject
 	{
 		bool Selected();
 		int Number();

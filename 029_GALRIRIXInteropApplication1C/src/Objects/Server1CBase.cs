@@ -16,12 +16,12 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		/// </summary>
 		public Server1CBase(string type1C) : base(null)
 		{
-			m_Type = Type.GetTypeFromProgID(type1C);
-			if (m_Type == null)
+			try { m_Value = Microsoft.VisualBasic.Interaction.CreateObject(type1C); } catch { }
+			if (m_Value == null)
 			{
 				throw new System.ApplicationException("Не удалось создать объект 1C.Предприятие.\r\nПроверьте, что программа 1С.Предприятие корректно установлена на данной машине.");
 			}
-			CreateInstance();
+			m_Type = m_Value.GetType();
 			m_Log.Info("Create COM App1c");
 		}
 
