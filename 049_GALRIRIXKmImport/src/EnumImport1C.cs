@@ -23,13 +23,13 @@ namespace GALRIRIX.KmImport
 
             int item_count = (int)menum.Count();
 
-            // Items are read from index 1 to Count-1, giving Count-1 elements; with Count 5 the
-            // array holds items 1..4.
-            IEnumItem[] enumItems = new IEnumItem[item_count - 1];
+            // 1C numbers the values from 1, so items 1..Count are read; with Count 5 the array
+            // holds items 1..5.
+            IEnumItem[] enumItems = new IEnumItem[item_count];
 
             MetadataItemEnum menumitem = new MetadataItemEnum(Server1C);
 
-            for (int i = 1; i < item_count; i++)
+            for (int i = 1; i <= item_count; i++)
             {
 
                 // One MetadataItemEnum is reused, and each Update repoints it at the next item
