@@ -46,7 +46,7 @@ namespace Xceed.Grid
     }
 
     /// <summary>The cell of a row under one column.</summary>
-    public abstract class Cell : AbstractCell
+    public abstract partial class Cell : AbstractCell
     {
         internal Column parentColumn;
         internal CellRow parentRow;

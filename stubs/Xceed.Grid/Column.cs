@@ -6,7 +6,7 @@ using System.Drawing;
 namespace Xceed.Grid
 {
     /// <summary>A column: which field it shows, its title, width, order, format and sort order.</summary>
-    public class Column : VisualGridElement
+    public partial class Column : VisualGridElement
     {
         internal DetailGrid parentGrid;
         private string title;

@@ -15,7 +15,7 @@ using Xceed.Grid.Editors;
 
 namespace Xceed.Grid
 {
-    public class GridControl : Control, ISupportInitialize
+    public partial class GridControl : Control, ISupportInitialize
     {
         /// <summary>A row placed by the layout, in content coordinates.</summary>
         private sealed class Placed

@@ -1,7 +1,6 @@
 using System;
 using System.Collections;
 using GALRIRIX.Interop.Application1C;
-using GALRIRIX.Interop.Application1C.Subkonto;
 using GALRIRIX.Interop.Application1C.Interfaces;
 
 namespace GALRIRIX.Interop.Application1C.Import.Enum
