@@ -26,7 +26,7 @@ namespace GALRIRIX.SyncData
         {
             // If the linked row is also missing from the replica, nothing is added and the insert
             // proceeds as is.
-            DataRow row = this.Master.FindInReplica(this.Master.ReplicaDb, this.Link);
+            DataRow row = this.Master.GetDataRowInReplicaDatabase(this.Master.ReplicaDb, this.Link);
             if (row != null)
             {
                 TableSimple table = this.Master.Tables.First(c => c.TableName == this.Link.Table.TableName);

@@ -27,10 +27,10 @@ namespace GALRIRIX.SyncData
         {
             List<Conflict> list = new List<Conflict>();
 
-            UtilsDatabase.ADataBase db = this.Master.MasterDb;
+            MasterStore.MasterDatabase db = this.Master.MasterDb;
 
             // проверка по ключам
-            TableSync tc = db.GetTableCached(obj.Table.TableName);
+            TableSync tc = db.FindTable(obj.Table.TableName);
             // Each key set that matches adds its own conflict, so one object may collect several.
             this.AddKeyConflict(list, tc, obj, obj.Keys);
 
