@@ -110,7 +110,9 @@ namespace Xceed.Grid
         /// <summary>Field name of the cell's column.</summary>
         public string FieldName => parentColumn?.FieldName ?? InitFieldName;
 
-        public string AccessibleName { get; set; }
+        private string accessibleName;
+        /// <summary>The name the cell is known by; unless set, its column's field name.</summary>
+        public string AccessibleName { get => accessibleName ?? ParentColumn?.FieldName; set => accessibleName = value; }
 
         internal string InitFieldName;
 
