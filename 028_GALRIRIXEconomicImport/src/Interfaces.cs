@@ -125,7 +125,7 @@ namespace GALRIRIX.Economic.Import {
     /// Объекты поддерживающие интерфейс предоставляют информацию, необходимую
     /// для работы импортера
     /// </summary>
-    public interface IHomeBase: GARTARO.Common.CS.BLL.IHome, ICustomFields, ICustomFieldsManipulation {
+    public interface IHomeBase: OBVEVO.Common.CS.BLL.IHome, ICustomFields, ICustomFieldsManipulation {
         
         /// <summary>
         /// Коллекция всех существующих EconomicItem
@@ -242,7 +242,7 @@ namespace GALRIRIX.Economic.Import {
         /// <summary>
         /// Used for MergedDuplicatedEconomicItem saving. In case of a merge exception during saving MergedDuplicatedEconomicItem, the initiator of the exception will be removed, and the destination will be updated through merging.
         /// </summary>
-        void SafeUpdateMergeBasedOnNewConflict(GARTARO.Common.CS.BLL.ITransaction t, DuplicatedEconomicItemException de, IResolver resolver);
+        void SafeUpdateMergeBasedOnNewConflict(OBVEVO.Common.CS.BLL.ITransaction t, DuplicatedEconomicItemException de, IResolver resolver);
     }
 
     /// <summary>
@@ -271,7 +271,7 @@ namespace GALRIRIX.Economic.Import {
         /// <param name="old">старый экземпляр, необходимо пытаться влить в него данные</param>
         /// <param name="merged">обновляемый вариант экземпляра, может содержать пустые реквизиты, которые пытаемся заполнить</param>
         /// <returns>результат слияния</returns>
-        IEconomicItem ResolveMerge(GARTARO.Common.CS.BLL.ITransaction t, IEconomicItem old, IEconomicItem merged);
+        IEconomicItem ResolveMerge(OBVEVO.Common.CS.BLL.ITransaction t, IEconomicItem old, IEconomicItem merged);
     }
     
     /// <summary>
@@ -327,7 +327,7 @@ namespace GALRIRIX.Economic.Import {
         /// <summary>
         /// Word forms of the column title
         /// </summary>
-        GARTARO.Common.CS.WordEnding ColumnTitle {get;}
+        OBVEVO.Common.CS.WordEnding ColumnTitle {get;}
 
         /// <summary>
         /// Возвращает строку, содержащую время импорта в примечание 

@@ -252,6 +252,17 @@ namespace GALRIRIX.Economic.Import
             }
         }
 
+        /// <summary>
+        /// Puts the step at its start once the wizard holds its import settings: the first source
+        /// type is selected and the settings' help link is shown.
+        /// </summary>
+        public void FirstPosition()
+        {
+            if (cboxSourceType.Items.Count > 0)
+                cboxSourceType.SelectedIndex = 0;
+            RunGetHelpLink();
+        }
+
         internal void RunGetHelpLink()
         {
             if (StepAssembly != null && StepAssembly.ImportSettings != null)

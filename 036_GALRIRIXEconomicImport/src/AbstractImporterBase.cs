@@ -9,18 +9,18 @@ namespace GALRIRIX.Economic.Import
 	/// Поведение импортера -- его цикл.
 	/// Вставляется в контроллер!!!!!!
 	/// </summary>
-	public abstract class AbstractImporterBase : GARTARO.Common.CS.Common.LongProcess
+	public abstract class AbstractImporterBase : OBVEVO.Common.CS.Common.LongProcess
 	{
 		#region string StartMessage(long length)
 		/// <summary>
 		/// Virtual so that file-based importers can add the file name; the length is reported as a
 		/// byte count.
 		/// </summary>
-		protected virtual GARTARO.Common.CS.Common.IMessageBuilder CreateStartMessage(long length)
+		protected virtual OBVEVO.Common.CS.Common.IMessageBuilder CreateStartMessage(long length)
 		{
 			return new __StartMessageBuilder(length);
 		}
-		private class __StartMessageBuilder : GARTARO.Common.CS.Common.IMessageBuilder
+		private class __StartMessageBuilder : OBVEVO.Common.CS.Common.IMessageBuilder
 		{
 			private long m_TempDBSize;
 			public __StartMessageBuilder(long length)
@@ -45,11 +45,11 @@ namespace GALRIRIX.Economic.Import
         /// The read count picks the word ending for "objects", so the count shown and the ending
         /// always agree.
         /// </summary>
-        protected GARTARO.Common.CS.Common.IMessageBuilder CreateFinishMessage(int read_count, int add_count)
+        protected OBVEVO.Common.CS.Common.IMessageBuilder CreateFinishMessage(int read_count, int add_count)
 		{
 			return new __FinishMessageBuilder(read_count, add_count);
 		}
-		private class __FinishMessageBuilder : GARTARO.Common.CS.Common.IMessageBuilder
+		private class __FinishMessageBuilder : OBVEVO.Common.CS.Common.IMessageBuilder
 		{
 			private int count;
 			private int add_count;
@@ -66,7 +66,7 @@ namespace GALRIRIX.Economic.Import
 					return string.Format(
 						"Прочитано {0} {1}, {2} добавлено, чтение закончено.", 
 						count, 
-						GARTARO.Common.CS.WordEnding.Objects.GetWordEnding(count),
+						OBVEVO.Common.CS.WordEnding.Objects.GetWordEnding(count),
 						add_count
 						);
 				}

@@ -36,11 +36,11 @@ namespace GALRIRIX.Economic.Import
         /// When WriteAbsolutePathForFile is false, only the file name is shown, so "C:\data\a.txt"
         /// appears as "a.txt".
         /// </summary>
-        protected override GARTARO.Common.CS.Common.IMessageBuilder CreateStartMessage(long length)
+        protected override OBVEVO.Common.CS.Common.IMessageBuilder CreateStartMessage(long length)
 		{
 			return new __MessageBuilder(length, m_FileName, WriteAbsolutePathForFile);
 		}
-		private class __MessageBuilder : GARTARO.Common.CS.Common.IMessageBuilder
+		private class __MessageBuilder : OBVEVO.Common.CS.Common.IMessageBuilder
 		{
 			private long m_TempDBSize;
             private string m_FileName;

@@ -109,7 +109,7 @@ namespace GALRIRIX.Economic.Import
 		/// <summary>
 		/// Uses the original home's clock, so imported items get the same time source as the base.
 		/// </summary>
-		public GARTARO.Common.CS.ITimeProvider TimeProvider
+		public OBVEVO.Common.CS.ITimeProvider TimeProvider
 		{
 			get{return original_home.TimeProvider;}
 		}

@@ -26,14 +26,14 @@ namespace GALRIRIX.Economic.Import
 
 		protected abstract IEconomicItem AddedItem(
 			IEconomicItem item,
-			out GARTARO.Common.CS.BLL.ITransaction transaction,
+			out OBVEVO.Common.CS.BLL.ITransaction transaction,
 			out string name);
 
 		/// <summary>
 		/// Returns true when the progress handler asks to stop. A duplicate is rolled back and
 		/// registered as a conflict; it is not counted as added.
 		/// </summary>
-		protected bool CommitAddItem_DoStop( string name_item, GARTARO.Common.CS.BLL.ITransaction t, int i,
+		protected bool CommitAddItem_DoStop( string name_item, OBVEVO.Common.CS.BLL.ITransaction t, int i,
 			ref int add_count)
 		{
 			try
@@ -96,7 +96,7 @@ namespace GALRIRIX.Economic.Import
 			// positions in the source; item counts only items that AddedItem returned.
 			foreach (IEconomicItem import_each in m_ImportSource)
 			{
-				GARTARO.Common.CS.BLL.ITransaction ITran;
+				OBVEVO.Common.CS.BLL.ITransaction ITran;
 				string strName;
 				IEconomicItem Item2 = this.AddedItem(import_each, out ITran, out strName);
 				if (Item2 != null)
@@ -122,22 +122,22 @@ namespace GALRIRIX.Economic.Import
 		/// <summary>
 		/// Here the length is a number of items, not bytes, and it is shown as a count of objects.
 		/// </summary>
-		protected override GARTARO.Common.CS.Common.IMessageBuilder CreateStartMessage(long length)
+		protected override OBVEVO.Common.CS.Common.IMessageBuilder CreateStartMessage(long length)
 		{
 			return new StartMessageBuilder(length);
 		}
 
-		#region GARTARO.Common.CS.Common.IMessageBuilder FillStateMessage...
+		#region OBVEVO.Common.CS.Common.IMessageBuilder FillStateMessage...
 
-		private GARTARO.Common.CS.Common.IMessageBuilder FillStateMessage(string name_item, int i)
+		private OBVEVO.Common.CS.Common.IMessageBuilder FillStateMessage(string name_item, int i)
 		{
 			return new InfoMessageBuilder(name_item, i);
 		}
-		private GARTARO.Common.CS.Common.IMessageBuilder FillStateMessage(string name_item, int i, IEnumerable warnings)
+		private OBVEVO.Common.CS.Common.IMessageBuilder FillStateMessage(string name_item, int i, IEnumerable warnings)
 		{
 			return new TransactionWarningsMessageBuilder(name_item, i, warnings);
 		}
-		private GARTARO.Common.CS.Common.IMessageBuilder StateMessage_AlreadyExists(string name_item, int i)
+		private OBVEVO.Common.CS.Common.IMessageBuilder StateMessage_AlreadyExists(string name_item, int i)
 		{
 			return new AlreadyExistsMessageBuilder(name_item, i);
 		}

@@ -7,7 +7,7 @@ using System.Text;
 
 namespace GALRIRIX.Economic.Import
 {
-	public class InfoMessageBuilder : GARTARO.Common.CS.Common.IMessageBuilder
+	public class InfoMessageBuilder : OBVEVO.Common.CS.Common.IMessageBuilder
 	{
 		protected string _name_item;
 		protected int i;

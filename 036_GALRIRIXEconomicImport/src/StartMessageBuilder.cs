@@ -7,7 +7,7 @@ using System.Security.Permissions;
 namespace GALRIRIX.Economic.Import
 {
 	// класс, который генерирует сообщения в процессе обработки
-	public class StartMessageBuilder : GARTARO.Common.CS.Common.IMessageBuilder
+	public class StartMessageBuilder : OBVEVO.Common.CS.Common.IMessageBuilder
 	{
 		private long m_TempDBSize = 0;
 
@@ -25,7 +25,7 @@ namespace GALRIRIX.Economic.Import
 				return string.Format(
 					"Начинается запись ({0} {1}).",
 					m_TempDBSize,
-					GARTARO.Common.CS.WordEnding.Objects.GetWordEnding((int)m_TempDBSize));
+					OBVEVO.Common.CS.WordEnding.Objects.GetWordEnding((int)m_TempDBSize));
 			}
 		}
 	}

@@ -7,7 +7,6 @@ using OBVEVO.Common;
 using OBVEVO.Common.CS.UI.Dialogs;
 using System.Threading;
 using OBVEVO.Common.CS.Common;
-using OBVEVO.Common.CS.UCProgress;
 using log4net;
 
 namespace GALRIRIX.Economic.Import
@@ -189,7 +188,7 @@ namespace GALRIRIX.Economic.Import
 
         private void ConfigureWizard()
         {
-            this.ConfigureWizard(
+            this.ConfigureWizard(new WizardStep[] {
                 new WizardStep(step_FileName.pnl, "Выбор источника данных", "Выберите источник данных, укажите настройки импорта", true, NextButtonText),
                 new WizardStep(step_ChooseTable.pnl, "Источник данных", "Выберите источник данных из которого следует импортировать", true, NextButtonText),
                 new WizardStep(step_FormatForColumns.pnl, "Формат столбцов", "Укажите форматы столбцов для распознавания", true, NextButtonText),
@@ -197,7 +196,7 @@ namespace GALRIRIX.Economic.Import
                 new WizardStep(step_ImportProcess.pnl, "Импорт данных", "Процесс импорта данных", false, NextButtonText),
                 new WizardStep(step_Conflicts.pnl, "Обнаруженные конфликты импорта", "", false, NextButtonText),
                 new WizardStep(new Panel(), "addition", "addition")
-            );
+            });
         }
 
         private Step Next(Step step)

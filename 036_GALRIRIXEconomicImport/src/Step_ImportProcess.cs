@@ -54,7 +54,7 @@ namespace GALRIRIX.Economic.Import
 		/// </summary>
 		private void InitializeComponent()
 		{
-			this.ucImportProcess = new GARTARO.Common.CS.UCProgress();
+			this.ucImportProcess = new OBVEVO.Common.CS.UCProgress();
 			this.pnl = new System.Windows.Forms.Panel();
 			this.pnl.SuspendLayout();
 			this.SuspendLayout();

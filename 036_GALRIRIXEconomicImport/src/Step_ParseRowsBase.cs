@@ -603,7 +603,7 @@ namespace GALRIRIX.Economic.Import
 		{
 			get
 			{
-				return new ParsedItemsAccessor(this.subj_list);			
+				return new ApprovedEnumerable(this.subj_list);			
 			}
 		}
 		

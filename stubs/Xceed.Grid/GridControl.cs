@@ -315,7 +315,12 @@ namespace Xceed.Grid
             }
         }
 
-        public Column CurrentColumn => currentCell?.ParentColumn;
+        /// <summary>The current cell's column; setting it moves the current cell to that column of the current row.</summary>
+        public Column CurrentColumn
+        {
+            get => currentCell?.ParentColumn;
+            set => CurrentCell = (currentRow as CellRow)?.Cells[value];
+        }
 
         /// <summary>The first row shown at the top of the scrolled part; setting it scrolls there.</summary>
         public Row FirstVisibleRow

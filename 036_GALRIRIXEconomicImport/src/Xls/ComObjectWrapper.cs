@@ -174,17 +174,16 @@ namespace GALRIRIX.Economic.Import.Xls
 	public class ExcelApplication : IDisposable
 	{
 		CultureInfo m_Culture;
-		Application m_Application;
+		dynamic m_Application;
         private Type m_Type;
 
 		/// <summary>
-		/// Starts Excel by its COM class id. The culture used for every late-bound call is the
+		/// Starts Excel through its ProgId. The culture used for every late-bound call is the
 		/// culture of the Excel UI language.
 		/// </summary>
 		public ExcelApplication()
 		{
-			Guid clsid = new Guid("00024500-0000-0000-C000-000000000046");
-			this.m_Application = (Application) Activator.CreateInstance(Marshal.GetTypeFromCLSID(clsid));
+			this.m_Application = Microsoft.VisualBasic.Interaction.CreateObject("Excel.Application");
 			this.m_Type = this.m_Application.GetType();
 			
 			int msoLangID = this.m_Application.LanguageSettings[Office.MsoAppLanguageID.msoLanguageIDUI];

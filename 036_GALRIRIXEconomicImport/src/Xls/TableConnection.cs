@@ -177,7 +177,7 @@ namespace GALRIRIX.Economic.Import.Xls
 	/// <summary>
 	/// One worksheet loaded in full into values, covering A1 through the last used cell.
 	/// </summary>
-	public class Source : ISource
+	public class Source : ISource, IEnumerable
 	{
 		#region Declares
         
@@ -211,7 +211,7 @@ namespace GALRIRIX.Economic.Import.Xls
                     {
                         using (ExcelCells cells = sheet.Cells())
                         {
-                            using (ExcelSpecialCells special = cells.SpecialCells(XlCellType.xlCellTypeLastCell))
+                            using (ExcelSpecialCells special = cells.SpecialCells(Excel.XlCellType.xlCellTypeLastCell))
                             {
                                 // The last used cell gives the row and column extent of the sheet.
                                 this.count = special.Row();

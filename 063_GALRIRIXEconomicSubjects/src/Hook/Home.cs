@@ -106,7 +106,7 @@ namespace GALRIRIX.Economic.Subjects.Hook
 		{
 			return originalHome.StartTransaction();
 		}
-    public GARTARO.Common.CS.ITimeProvider TimeProvider
+    public OBVEVO.Common.CS.ITimeProvider TimeProvider
     {
       get { return originalHome.TimeProvider; }
     }

@@ -823,7 +823,7 @@ namespace GALRIRIX.Economic.Subjects.Import
 
 		#region Overried	
 
-		protected override GARTARO.Common.CS.UI.Dialogs.WizardBase  CreateImportWizard()
+		protected override OBVEVO.Common.CS.UI.Dialogs.WizardBase  CreateImportWizard()
 		{
 			return iw;
 		}
@@ -833,7 +833,7 @@ namespace GALRIRIX.Economic.Subjects.Import
 		#region Implementation
 
 		// Сборка шагов
-		GARTARO.Common.CS.UI.Dialogs.WizardBase iw;
+		OBVEVO.Common.CS.UI.Dialogs.WizardBase iw;
 
 		#endregion
 	}

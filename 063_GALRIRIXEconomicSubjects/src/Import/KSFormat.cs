@@ -155,7 +155,7 @@ namespace GALRIRIX.Economic.Subjects.Import
             var ad = (IFullAddressed)em;
             if (txt != "")
             {
-                foreach (GARTARO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
+                foreach (OBVEVO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
                     a.AddressLine = txt;
             }
         }
@@ -196,7 +196,7 @@ namespace GALRIRIX.Economic.Subjects.Import
             var ad = (IFullAddressed)em;
             if (txt != "")
             {
-                foreach (GARTARO.Common.CS.USettings.IAddressWithCustomProvince a in ParsersForColumnForm.GetAddress(ad))
+                foreach (OBVEVO.Common.CS.USettings.IAddressWithCustomProvince a in ParsersForColumnForm.GetAddress(ad))
                     a.Province = txt;
             }
         }
@@ -233,7 +233,7 @@ namespace GALRIRIX.Economic.Subjects.Import
             var ad = (IFullAddressed)em;
             if (txt != "")
             {
-                foreach (GARTARO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
+                foreach (OBVEVO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
                     a.City = txt;
             }
         }
@@ -269,7 +269,7 @@ namespace GALRIRIX.Economic.Subjects.Import
             var ad = (IFullAddressed)em;
             if (txt != "")
             {
-                foreach (GARTARO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
+                foreach (OBVEVO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
                     a.ZipCode = txt;
             }
         }

@@ -1,7 +1,7 @@
 namespace GALRIRIX.Economic.Subjects.Import
 {
     using System;
-    using GARTARO.Common.CS.USettings;
+    using OBVEVO.Common.CS.USettings;
     using Economic.Import;
     using Economic.Subjects.Mock;
 
@@ -144,7 +144,7 @@ namespace GALRIRIX.Economic.Subjects.Import
             var ad = (IFullAddressed)em;
             if (txt != "")
             {
-                foreach (GARTARO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
+                foreach (OBVEVO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
                 {
                     // House, flat, building and street exist only on AddressWithExtraFields; any
                     // other address kind is skipped without notice.
@@ -184,7 +184,7 @@ namespace GALRIRIX.Economic.Subjects.Import
             var ad = (IFullAddressed)em;
             if (txt != "")
             {
-                foreach (GARTARO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
+                foreach (OBVEVO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
                 {
                     var aw = a as Economic.Subjects.Mock.AddressWithExtraFields;
                     if (aw != null) aw.FlatNumber = txt;
@@ -223,7 +223,7 @@ namespace GALRIRIX.Economic.Subjects.Import
             var ad = (IFullAddressed)em;
             if (txt != "")
             {
-                foreach (GARTARO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
+                foreach (OBVEVO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
                 {
                     var aw = a as Economic.Subjects.Mock.AddressWithExtraFields;
                     if (aw != null) aw.Building = txt;
@@ -260,7 +260,7 @@ namespace GALRIRIX.Economic.Subjects.Import
             var ad = (IFullAddressed)em;
             if (txt != "")
             {
-                foreach (GARTARO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
+                foreach (OBVEVO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
                 {
                     var aw = a as Economic.Subjects.Mock.AddressWithExtraFields;
                     if (aw != null) aw.Street = txt;

@@ -6,7 +6,7 @@ namespace GALRIRIX.Economic.Subjects.Import
     using Economic.Subjects.Mock;
 
     using Economic.Import;
-    using GARTARO.Common.CS.USettings;
+    using OBVEVO.Common.CS.USettings;
 
     public class AddressFullParser : ICellParser
     {
@@ -98,7 +98,7 @@ namespace GALRIRIX.Economic.Subjects.Import
                     string r = m.Value.Trim(',', ' ');
                     if (r != "")
                     {
-                        foreach (GARTARO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
+                        foreach (OBVEVO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
                             a.AddressLine = r;
                     }
                 }
@@ -150,7 +150,7 @@ namespace GALRIRIX.Economic.Subjects.Import
                         : m.Value.Trim(',', ' ');
                     if (r != "")
                     {
-                        foreach (GARTARO.Common.CS.USettings.IAddressWithCustomProvince a in ParsersForColumnForm.GetAddress(ad))
+                        foreach (OBVEVO.Common.CS.USettings.IAddressWithCustomProvince a in ParsersForColumnForm.GetAddress(ad))
                             a.Province = r;
                     }
                 }
@@ -202,7 +202,7 @@ namespace GALRIRIX.Economic.Subjects.Import
                         : m.Value.Trim(',', ' ');
                     if (r != "")
                     {
-                        foreach (GARTARO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
+                        foreach (OBVEVO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
                             a.City = r;
                     }
                 }
@@ -249,7 +249,7 @@ namespace GALRIRIX.Economic.Subjects.Import
                     string r = m.Value.Trim(',', ' ');
                     if (r != "")
                     {
-                        foreach (GARTARO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
+                        foreach (OBVEVO.Common.CS.USettings.IAddressWithoutProvince a in ParsersForColumnForm.GetAddress(ad))
                             a.ZipCode = r;
                     }
                 }

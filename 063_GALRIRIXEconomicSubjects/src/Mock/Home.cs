@@ -169,9 +169,9 @@ namespace GALRIRIX.Economic.Subjects.Mock
      }
     }
 
-    public virtual GARTARO.Common.CS.ITimeProvider TimeProvider
+    public virtual OBVEVO.Common.CS.ITimeProvider TimeProvider
     {
-     get { return new GARTARO.Common.CS.SimpleTimeProvider(); }
+     get { return new OBVEVO.Common.CS.SimpleTimeProvider(); }
     }
 
     /// <summary>

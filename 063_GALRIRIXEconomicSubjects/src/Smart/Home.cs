@@ -32,7 +32,7 @@ namespace GALRIRIX.Economic.Subjects.Smart
 
 
    #region Transaction - Specific part
-    public override GARTARO.Common.CS.BLL.ITransaction StartTransaction()
+    public override OBVEVO.Common.CS.BLL.ITransaction StartTransaction()
     {
      return new Transaction(this);
     }
@@ -44,12 +44,12 @@ namespace GALRIRIX.Economic.Subjects.Smart
    /// Goes to the buffer, not the original home, so nothing reaches the original until AddItem
    /// copies it there.
    /// </summary>
-   public INaturalPerson AddNaturalPerson(GARTARO.Common.CS.BLL.ITransaction t)
+   public INaturalPerson AddNaturalPerson(OBVEVO.Common.CS.BLL.ITransaction t)
    {
     return BufferHome.AddNaturalPerson(t);
    }
 
-   public ILegalPerson AddLegalPerson(GARTARO.Common.CS.BLL.ITransaction t)
+   public ILegalPerson AddLegalPerson(OBVEVO.Common.CS.BLL.ITransaction t)
    {
     return BufferHome.AddLegalPerson(t);
    }

@@ -25,7 +25,7 @@ namespace GALRIRIX.Economic.Subjects.Smart
 		/// other kinds fail at that cast. Values are copied before ChangeFields and custom fields
 		/// are handled, so both of those see the copied data.
 		/// </summary>
-		protected override void AddItem(IEconomicItem em, ref GARTARO.Common.CS.BLL.ITransaction t)
+		protected override void AddItem(IEconomicItem em, ref OBVEVO.Common.CS.BLL.ITransaction t)
 		{
       if (typeof(ILegalPerson).IsAssignableFrom(em.Type))
       {

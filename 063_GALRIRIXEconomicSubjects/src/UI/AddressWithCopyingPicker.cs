@@ -5,8 +5,8 @@ namespace GALRIRIX.Economic.Subjects.UI
   using System.Drawing;
   using System.ComponentModel;
   using System.Windows.Forms;
-  using GARTARO.Common.CS.USettings;
-  using GARTARO.Common.CS.Controls;
+  using OBVEVO.Common.CS.USettings;
+  using OBVEVO.Common.CS.Controls;
   using GARTARO.Common.CS;
 
   /// <summary>
@@ -16,7 +16,7 @@ namespace GALRIRIX.Economic.Subjects.UI
   {
     #region controls
     /* Controls */
-    private GARTARO.Common.CS.Controls.AddressPicker addressPicker;
+    private OBVEVO.Common.CS.Controls.AddressPicker addressPicker;
     private System.Windows.Forms.LinkLabel linklblCopyFrom2;
     private System.Windows.Forms.Label lOr;
     private System.Windows.Forms.LinkLabel linklblCopyFrom1;
@@ -114,7 +114,7 @@ namespace GALRIRIX.Economic.Subjects.UI
       this.lOr = new System.Windows.Forms.Label();
       this.linklblCopyFrom1 = new System.Windows.Forms.LinkLabel();
       this.lCopyFrom = new System.Windows.Forms.Label();
-      this.addressPicker = new GARTARO.Common.CS.Controls.AddressPicker();
+      this.addressPicker = new OBVEVO.Common.CS.Controls.AddressPicker();
       this.SuspendLayout();
       // 
       // linklblCopyFrom2

@@ -4,8 +4,8 @@ namespace GALRIRIX.Economic.Subjects.UI
   using System.Drawing;
   using System.ComponentModel;
   using System.Windows.Forms;
-  using GARTARO.Common.CS.USettings;
-  using GARTARO.Common.CS.Controls;
+  using OBVEVO.Common.CS.USettings;
+  using OBVEVO.Common.CS.Controls;
   using GARTARO.Common.CS;
 
   /// <summary>

@@ -11,7 +11,7 @@ namespace GALRIRIX.Economic.Subjects.UI
     /// </summary>
     public class AddressWithCopyingPicker : System.Windows.Forms.UserControl
     {
-        private GARTARO.Common.CS.Controls.AddressPicker addressPicker;
+        private OBVEVO.Common.CS.Controls.AddressPicker addressPicker;
         private System.Windows.Forms.LinkLabel linklblCopyFrom2;
         private System.Windows.Forms.Label lOr;
         private System.Windows.Forms.LinkLabel linklblCopyFrom1;
@@ -30,7 +30,7 @@ namespace GALRIRIX.Economic.Subjects.UI
         }
         
 
-        public GARTARO.Common.CS.Controls.AddressPicker Original
+        public OBVEVO.Common.CS.Controls.AddressPicker Original
         {
             get
             {
@@ -50,7 +50,7 @@ namespace GALRIRIX.Economic.Subjects.UI
             Original.InitializeValidation(handler);
         }
 
-        public void ValidateControls(GARTARO.Common.CS.ValidationContext validator)
+        public void ValidateControls(OBVEVO.Common.CS.ValidationContext validator)
         {
             Original.ValidateControls(validator);
         }

@@ -295,7 +295,7 @@ namespace GALRIRIX.Economic.Subjects.UI
             addressReal.InitializeValidation(handler);
         }
 
-        public void ValidateControls(GARTARO.Common.CS.ValidationContext m_Validator)
+        public void ValidateControls(OBVEVO.Common.CS.ValidationContext m_Validator)
         {
             addressPost.ValidateControls(m_Validator);
             addressLegal.ValidateControls(m_Validator);

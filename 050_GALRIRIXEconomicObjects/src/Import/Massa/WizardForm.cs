@@ -17,7 +17,7 @@ namespace GALRIRIX.Economic.Objects.Import.Massa
             Init();
         }
 
-        protected override GARTARO.Common.CS.UI.Dialogs.WizardBase CreateImportWizard()
+        protected override OBVEVO.Common.CS.UI.Dialogs.WizardBase CreateImportWizard()
         {
             // SetHome must run after construction so that the working Home wraps the settings'
             // Home.
