@@ -1,7 +1,6 @@
 using System.Collections;
 using System.Text;
 using OBVEVO.Common.CS.Common;
-using OBVEVO.Common.CS.WordEnding;
 
 namespace GALRIRIX.Economic.Subjects
 {

@@ -39,10 +39,10 @@ namespace GALRIRIX.Economic.Subjects
 		// максимальная длина для пользовательского поля
 		public int MaxLength_CustomField = 255;
 
-		public void Check ( Import.ICustomFields customFieldsPerson, ref ArrayList cur_fields )
+		public void Check ( GALRIRIX.Economic.Import.ICustomFields customFieldsPerson, ref ArrayList cur_fields )
 		{
 			// Every custom field is held to the same limit and reported under its own name.
-			foreach ( Import.ICustomField cs in customFieldsPerson.CustomFields )
+			foreach ( GALRIRIX.Economic.Import.ICustomField cs in customFieldsPerson.CustomFields )
 			{
 				cs.Value = FixLengthField( cs.Value, cs.Name, MaxLength_CustomField, ref cur_fields );
 			}
@@ -316,7 +316,7 @@ namespace GALRIRIX.Economic.Subjects
 
 			if ( custom_fields_checker != null )
 			{
-				Import.ICustomFields cfsubj = em as Import.ICustomFields;
+				GALRIRIX.Economic.Import.ICustomFields cfsubj = em as GALRIRIX.Economic.Import.ICustomFields;
 				if ( cfsubj != null )
 				{
 					custom_fields_checker.Check( cfsubj, ref cut_fields );

@@ -6,7 +6,6 @@ using GALRIRIX.Economic.Import;
 using OBVEVO.Common.CS.Common;
 using OBVEVO.Common.CS.BLL;
  
-using OBVEVO.Common.CS.WordEnding;
 
 namespace GALRIRIX.Economic.Subjects
 {

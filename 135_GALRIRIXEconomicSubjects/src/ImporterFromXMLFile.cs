@@ -4,7 +4,6 @@ using System.IO;
 using System.Text;
 using System.Xml;
 using GALRIRIX.Economic.Import;
-using OBVEVO.Common.CS.WordEnding;
 using OBVEVO.Common.CS.BLL;
 using OBVEVO.Common.CS.Common;
 

@@ -269,7 +269,7 @@ namespace GALRIRIX.Economic.Subjects
                         {
                             if (reader.Read() && reader.NodeType == XmlNodeType.Text)
                             {
-                                lp.Phone = reader.Value;
+                                ((IPhoned)lp).Phone = reader.Value;
                             }
                         }
                         break;

@@ -262,7 +262,7 @@ namespace GALRIRIX.Economic.Subjects
                         {
                             if (reader.Read() && reader.NodeType == XmlNodeType.Text)
                             {
-                                np.Phone = reader.Value;
+                                ((IPhoned)np).Phone = reader.Value;
                             }
                         }
                         break;

@@ -43,7 +43,7 @@ namespace GALRIRIX.Economic.Subjects
 				{
 					// The field list is taken from the existing item, then extended with one
 					// specifier for each custom field of the new item.
-					IFieldSpecifier[] fs = Merge.FieldSpecifierFactory.GetSpecifiers((ISubject)de.m_OldItem);
+					IFieldSpecifier[] fs = Merger.SubjectMergeSpecifiers.GetMergeSpecifiers((ISubject)de.m_OldItem);
 					ICustomFields cfNewItem = de.m_NewItem as ICustomFields;
 					if (cfNewItem != null)
 					{

@@ -54,7 +54,7 @@ namespace GALRIRIX.Economic.Subjects.Import
 
 			np = new S_Import.NaturalPerson();
 			lp = new S_Import.LegalPerson();
-			status = Status.Unparsed;
+			status = Status.isUndefined;
 
 			((INoteable)lp).Note = note;
 			((INoteable)np).Note = note;

@@ -8,8 +8,6 @@ using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.Common;
 using OBVEVO.Common.CS.UI;
 using OBVEVO.Common.CS.UI.Dialogs;
-using OBVEVO.Common.CS.IO.SimpleReader;
-using OBVEVO.Common.CS.Config;
 using GALRIRIX.Economic.Import;
 using GALRIRIX.Economic.Subjects.UI;
 using GALRIRIX.Economic.Subjects.Smart;
@@ -290,7 +288,7 @@ namespace GALRIRIX.Economic.Subjects.Import
         /// <summary>
         /// Конструктор шагов.
         /// </summary>
-        public StepAssembly_ExternalProcess(GALRIRIX.Economic.Import.AbstractImporterBase process, Settings settings, IESHome Home, LengthFieldsChecker checker)
+        public StepAssembly_ExternalProcess(GALRIRIX.Economic.Import.AbstractImporterBase process, Settings settings, IESHome Home, Smart.LengthFieldsChecker checker)
         {
             // A null settings argument keeps the default Settings created by the field
             // initializer.

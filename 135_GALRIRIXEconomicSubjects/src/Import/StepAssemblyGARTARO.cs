@@ -4,8 +4,6 @@ using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.Common;
 using OBVEVO.Common.CS.UI;
 using OBVEVO.Common.CS.UI.Dialogs;
-using OBVEVO.Common.CS.IO.SimpleReader;
-using OBVEVO.Common.CS.Config;
 using GALRIRIX.Economic.Import;
 using GALRIRIX.Economic.Subjects.UI;
 using GALRIRIX.Economic.Subjects.Smart;

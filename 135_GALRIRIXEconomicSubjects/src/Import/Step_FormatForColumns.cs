@@ -172,7 +172,7 @@ namespace GALRIRIX.Economic.Subjects.Import
 		/// <summary>
 		/// Matches the exact runtime type only, so subclasses of the given type do not count.
 		/// </summary>
-		public bool ExistParser(IEnumerable cell, Type type)
+		public bool ExistParser(IEnumerable cell, System.Type type)
 		{
 			foreach (object o in cell)
 				if (o.GetType() == type)

@@ -93,7 +93,7 @@ namespace GALRIRIX.Economic.Subjects.Import
 		/// <summary>
 		/// Always returns the single Minimum2 panel, whatever the type.
 		/// </summary>
-		public PanelItem SelectPanel(Type type)
+		public PanelItem SelectPanel(System.Type type)
 		{
 			return Enumerable.First(Panels);
 		}

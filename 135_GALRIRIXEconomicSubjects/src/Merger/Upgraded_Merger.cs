@@ -473,10 +473,10 @@ namespace GALRIRIX.Economic.Subjects.Merger
 
         /// <summary>
         /// The merged object starts as a copy based on the old record. Identical records are marked
-        /// Drop automatically; all others stay Undefined until the user decides.
+        /// Equal automatically; all others stay Conflicted until the user decides.
         /// </summary>
         public Conflict(ISubject Old, ISubject New, ISubject Merged)
-            : base(Old, New, Merged, Old.SpecifyFields())
+            : base(Old, New, Merged, SubjectMergeSpecifiers.GetMergeSpecifiers(Old))
         {
             MergeBasedOnOld();
             Decision = CalculateDecisionByComparing();
@@ -526,10 +526,10 @@ namespace GALRIRIX.Economic.Subjects.Merger
 
 
 		/// <summary> Метод, сравнивает содержимое полей. </summary>
-		/// <remarks>Если поля равны, решение ConflictDecision.Drop, иначе ConflictDecision.Undefined</remarks>
+		/// <remarks>Если поля равны, решение ConflictDecision.Equal, иначе ConflictDecision.Conflicted</remarks>
 		public ConflictDecision CalculateDecisionByComparing()
 		{
-			return AreEqual(m_Old, m_New) ? ConflictDecision.Drop : ConflictDecision.Undefined;
+			return AreEqual(m_Old, m_New) ? ConflictDecision.Equal : ConflictDecision.Conflicted;
 		}
         /// <summary> Метод проверки сходства двух объектов </summary>
         /// <remarks>Объекты равны, если все поля, указанные em1.SpecifyFields(), равны </remarks>
@@ -540,7 +540,7 @@ namespace GALRIRIX.Economic.Subjects.Merger
         {
             // Only the fields specified by em1 are compared, so the result can differ when the
             // arguments are swapped. Values are compared as strings with ordinal equality.
-            foreach (IFieldSpecifier currentField in em1.SpecifyFields())
+            foreach (IFieldSpecifier currentField in SubjectMergeSpecifiers.GetMergeSpecifiers(em1))
             {
                 string em1FldVal = currentField.GetValue(em1);
                 string em2FldVal = currentField.GetValue(em2);

@@ -25,7 +25,7 @@ namespace GALRIRIX.Economic.Subjects.Merger
         /// The wizard is created before the form layout. SetHome needs the wizard's checkbox, which
         /// the wizard's constructor has already built.
         /// </summary>
-        public WizardForm(IESHome Home, LengthFieldsChecker checker)
+        public WizardForm(IESHome Home, Smart.LengthFieldsChecker checker)
         {
             ImportObjectsWizard = new ImportWizardUC();
             InitializeComponent();
@@ -36,7 +36,7 @@ namespace GALRIRIX.Economic.Subjects.Merger
         /// SetProcess must come after CreateWithoutChoosingSource, because that mode skips file
         /// selection and imports straight from the given process.
         /// </summary>
-        public WizardForm(IESHome Home, AbstractImporterBase process, LengthFieldsChecker checker)
+        public WizardForm(IESHome Home, AbstractImporterBase process, Smart.LengthFieldsChecker checker)
         {
             ImportObjectsWizard = ImportWizardUC.CreateWithoutChoosingSource();
             ImportObjectsWizard.SetHome(Home, checker);

@@ -1,7 +1,6 @@
 using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.BLL;
 using OBVEVO.Common.CS.USettings;
-using AMA.Subject.Contexts;
 using GALRIRIX.Economic.Subjects;
 
 namespace GALRIRIX.Economic.Subjects.Mock

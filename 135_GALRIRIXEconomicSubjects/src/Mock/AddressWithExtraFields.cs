@@ -1,4 +1,3 @@
-using AMA.Subject.Contexts;
 using GALRIRIX.Economic.Subjects; 
 using System.ComponentModel;
 using System.Text;

@@ -1,6 +1,5 @@
 using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.BLL;
-using AMA.Subject.Contexts;
 using System.ComponentModel;
 
 namespace GALRIRIX.Economic.Subjects.Mock

@@ -5,13 +5,12 @@ using System.Collections;
 using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.BLL;
 using OBVEVO.Common.CS.USettings;
-using AMA.Subject.Contexts;
 using GALRIRIX.Economic.Subjects;
 using GALRIRIX.Economic.Subjects.NumberingProcessor;
 
 namespace GALRIRIX.Economic.Subjects.Mock
 {
-	public class LegalPerson : Subject, ILegalPerson
+	public class LegalPerson : Subject, ILegalPerson, IAdditionalDataLegalPerson
 	{
 		/// <summary>
 		/// Starts as a boxed Guid.Empty. Compare with Equals, since == on object compares

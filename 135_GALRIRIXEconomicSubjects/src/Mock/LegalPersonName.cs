@@ -1,6 +1,5 @@
 using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.BLL;
-using AMA.Subject.Contexts;
 using GALRIRIX.Economic.Subjects;
 using GALRIRIX.Economic.Subjects.NumberingProcessor;
 

@@ -65,9 +65,9 @@ namespace GALRIRIX.Economic.Subjects.Mock
 			Subject s = subject as Subject;
 			if (s != null)
 			{
-                s.accs.Remove(this);
-				if (s.main_account == this)
-					s.main_account = null;
+                s.m_BankAccounts.Remove(this);
+				if (s.fMainBankAccount == this)
+					s.fMainBankAccount = null;
 			}
 		}
 			
@@ -191,7 +191,7 @@ namespace GALRIRIX.Economic.Subjects.Mock
 		
 		public void Delete()
 		{
-			subject.cis.Remove(this);
+			subject.m_Contacts.Remove(this);
 		}
 		
 		#region COPIES

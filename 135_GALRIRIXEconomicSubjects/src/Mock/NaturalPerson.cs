@@ -3,13 +3,12 @@ using System.ComponentModel;
 using System.Collections;
 using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.BLL;
-using AMA.Subject.Contexts;
 using GALRIRIX.Economic.Subjects;
 
 
 namespace GALRIRIX.Economic.Subjects.Mock
 {
-	public class NaturalPerson : Subject, INaturalPerson
+	public class NaturalPerson : Subject, INaturalPerson, IAdditionalDataNaturalPerson
 	{
 		/// <summary>
 		/// Starts as a boxed Guid.Empty. Being object, it can hold any key type, so compare with

@@ -1,7 +1,6 @@
 using System.ComponentModel;
 using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.BLL;
-using AMA.Subject.Contexts;
 using GALRIRIX.Economic.Subjects;
 
 namespace GALRIRIX.Economic.Subjects.Mock

@@ -1,7 +1,6 @@
 using System;
 using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.BLL;
-using AMA.Subject.Contexts;
 using GALRIRIX.Economic.Subjects;
 using GALRIRIX.Economic.Subjects.NumberingProcessor;
 using System.ComponentModel;

@@ -3,7 +3,6 @@ using System.Collections;
 using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.BLL;
 using OBVEVO.Common.CS.USettings;
-using AMA.Subject.Contexts;
 using GALRIRIX.Economic.Subjects; 
 
 

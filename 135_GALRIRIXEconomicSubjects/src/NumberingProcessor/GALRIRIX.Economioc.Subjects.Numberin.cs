@@ -1,7 +1,6 @@
 using System;
 using System.Data.SqlClient;
 using OBVEVO.Common.CS.BLL;
-using OBVEVO.Common.CS.DB;
 
 namespace GALRIRIX.Economic.Subjects.NumberingProcessor 
 {

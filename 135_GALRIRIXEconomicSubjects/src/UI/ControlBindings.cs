@@ -71,7 +71,7 @@ namespace GALRIRIX.Economic.Subjects.UI
         /// <param name="Name"></param>
         /// <param name="tp"></param>
         /// <returns></returns>
-        private static FieldInfo GetFieldInfoByNameAndType(object tools, Type tp, string Name)
+        private static FieldInfo GetFieldInfoByNameAndType(object tools, System.Type tp, string Name)
         {
             // GetFields without flags returns only public instance and static fields, so private
             // controls are never matched.
@@ -142,7 +142,7 @@ namespace GALRIRIX.Economic.Subjects.UI
         {
             BindControlsByNames(this, ctrl);
 
-            Type tp = this.GetType();
+            System.Type tp = this.GetType();
             FieldInfo[] fields = tp.GetFields();
             foreach (FieldInfo f in fields)
             {
@@ -170,7 +170,7 @@ namespace GALRIRIX.Economic.Subjects.UI
 			// ComboBox. It stops at the first failure, so only one unbound field is logged.
 			get 
 			{
-				Type tp = this.GetType();
+				System.Type tp = this.GetType();
 				FieldInfo[] fields = tp.GetFields();
 				foreach(FieldInfo f in fields)
 				{
@@ -204,7 +204,7 @@ namespace GALRIRIX.Economic.Subjects.UI
 		/// </summary>
 		public virtual void InitHandlers()
 		{
-			Type tp = this.GetType();
+			System.Type tp = this.GetType();
 			FieldInfo[] fields = tp.GetFields();
 			foreach(FieldInfo f in fields)
 			{
@@ -252,7 +252,7 @@ namespace GALRIRIX.Economic.Subjects.UI
 		{
 			set
 			{
-				Type tp = this.GetType();
+				System.Type tp = this.GetType();
 				FieldInfo[] fields = tp.GetFields();
 				foreach(FieldInfo f in fields)
 				{

@@ -51,7 +51,7 @@ namespace GALRIRIX.Economic.Subjects.UI
         /// The type switches between the person kinds; ChangeEvent lets the form react to that
         /// switch.
         /// </summary>
-        Type CurrentType { get; set; }
+        System.Type CurrentType { get; set; }
         EventHandler ChangeEvent { get; set; }
 
         bool ReadOnly { set; }

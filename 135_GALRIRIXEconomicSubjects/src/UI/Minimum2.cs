@@ -8,7 +8,7 @@ namespace GALRIRIX.Economic.Subjects.UI
     /// Subject card: the name picker on the left, the address picker on the right, and below them
     /// the e-mail and note fields.
     /// </summary>
-    public class Minimum2 : Economic.Import.PanelItem, Subject.ISubjectControls
+    public class Minimum2 : Economic.Import.PanelItem
     {
         private TypedNamePicker typedNamePicker;
         private AddressesPicker addressesPicker;
@@ -97,7 +97,7 @@ namespace GALRIRIX.Economic.Subjects.UI
         //--------------------------------------------------------------
 
 
-        public override Type CurrentType
+        public override System.Type CurrentType
         {
             get
             {

@@ -1,18 +1,9 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using Merger.Basic;
-using Merger.Basic.UI;
-using Merger.Advanced;
-using Merger.Classifiers;
 using GARTARO.Common;
-using GALRIRIX.Economic.Subjects.DataLoading;
-using GALRIRIX.Economic.Subjects.EstateManager;
 using GALRIRIX.Economic.Subjects.UI.Icons;
 using GALRIRIX.Economic.Import;
-using GALRIRIX.Economic.Subjects.UI.NaturalPersonName.Model;
-using GALRIRIX.Economic.Subjects.UI.NaturalPersonName.Controller;
-using GALRIRIX.Economic.Subjects.UI.NaturalPersonName.View;
 
 namespace GALRIRIX.Economic.Subjects.UI
 {

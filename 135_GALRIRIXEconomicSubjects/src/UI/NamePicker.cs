@@ -90,7 +90,7 @@ namespace GALRIRIX.Economic.Subjects.UI
         }
 
 
-        public void SetModeForType(Type type)
+        public void SetModeForType(System.Type type)
         {
             m_forControlInterface.SetModeForType(type);
         }

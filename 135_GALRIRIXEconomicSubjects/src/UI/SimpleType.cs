@@ -2,8 +2,6 @@ using System;
 using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
-using Merger.Basic;
-using GALRIRIX.Economic.Subjects.EstateManager;
 
 namespace GALRIRIX.Economic.Subjects.UI 
 {

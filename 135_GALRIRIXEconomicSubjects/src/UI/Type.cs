@@ -2,9 +2,6 @@ using System;
 using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
-using Merger.Basic;
-using GALRIRIX.Economic.Subjects.EstateManager;
-using GALRIRIX.Economic.Subjects.DataLoading;
 
 namespace GALRIRIX.Economic.Subjects.UI
 {
@@ -82,7 +79,7 @@ namespace GALRIRIX.Economic.Subjects.UI
 
         /// <summary>Загрузка данных.</summary>
         /// <param name="em">Номенклатурная еденица из которой мы производим загрузку данных.</param>
-        public void DataLoad(GALRIRIX.Economic.Subjects.EstateManager.ISubject em)
+        public void DataLoad(ISubject em)
 		{
 			// Loading also locks the type choice, since SimpleType.DataLoad sets ReadOnly.
 			simpleType.DataLoad(em);

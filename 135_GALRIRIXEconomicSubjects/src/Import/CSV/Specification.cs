@@ -6,7 +6,7 @@ namespace GALRIRIX.Economic.Subjects.Import.CSV
 	public class Specification : FileTypeSpecification
 	{
 		public Specification() : base(
-			    SourceType.Csv, // SourceType
+			    SourceType.CSV, // SourceType
 			    "Старый формат CSV-файл (CSV)", // Name
 			    "CSV", // Shortname
 			    "CSV (*.csv)") // Filter

@@ -11,7 +11,7 @@ namespace GALRIRIX.Economic.Subjects.Import.OpeOfficeCSV
 	{
 		public Specification() :
 			base(
-				SourceType.ManualCSV, // SourceType
+				SourceType.OpenOfficeScv, // SourceType
 				"Формат OpenOffice CSV (CSV)", // Name
 				"CSV", // Shortname
 				"CSV (*.csv)") // Filter

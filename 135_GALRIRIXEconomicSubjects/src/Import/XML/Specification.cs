@@ -6,7 +6,7 @@ namespace GALRIRIX.Economic.Subjects.Import.XML
 	{
 		public Specification()
 			: base(
-				SourceType.Xml, // SourceType
+				SourceType.XML, // SourceType
 				"XML-файл (XML)", // Name
 				"XML", // Shortname
 				"XML (*.xml)") // Filter

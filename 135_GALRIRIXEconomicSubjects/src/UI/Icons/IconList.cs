@@ -2,7 +2,6 @@ namespace GALRIRIX.Economic.Subjects.UI.Icons {
 	using System;
     using System.Drawing;
     using System.Reflection;
-	using Merger.Basic;
 
 	#region IconList
 
