@@ -114,6 +114,7 @@ namespace Xceed.Grid
             {
                 EndCellEdit(false);
                 master.DataSource = value;
+                DataSourceChanged?.Invoke(this, EventArgs.Empty);
             }
         }
 
@@ -163,6 +164,9 @@ namespace Xceed.Grid
         }
 
         public bool AllowCellNavigation { get; set; } = true;
+
+        /// <summary>Whether a click selects rows; the current row still follows the clicks when not.</summary>
+        public new bool CanSelect { get; set; } = true;
         public Color GridLineColor { get; set; } = SystemColors.ControlLight;
         public Color GridLineBackColor { get; set; } = Color.Transparent;
         public DashStyle GridLineStyle { get; set; } = DashStyle.Solid;
@@ -242,6 +246,8 @@ namespace Xceed.Grid
         public event EventHandler CurrentRowChanged;
         public event EventHandler CurrentCellChanged;
         public event EventHandler CurrentColumnChanged;
+        public event EventHandler GroupingUpdated;
+        public event EventHandler DataSourceChanged;
         public event EventHandler FirstVisibleColumnChanged;
         public event AddingDataRowEventHandler AddingDataRow;
         public event GroupAddedEventHandler GroupAdded;
@@ -258,6 +264,8 @@ namespace Xceed.Grid
         internal void RaiseGroupAdded(Group group, DataRow row) => GroupAdded?.Invoke(this, new GroupAddedEventArgs(group, row));
 
         internal void RaiseInitializingDetailGrid(DetailGrid grid) => InitializingDetailGrid?.Invoke(this, new InitializingDetailGridEventArgs(grid));
+
+        internal void RaiseGroupingUpdated() => GroupingUpdated?.Invoke(this, EventArgs.Empty);
 
         internal void SelectionChanged()
         {
@@ -861,7 +869,7 @@ namespace Xceed.Grid
 
         private void SelectByMouse(Row row)
         {
-            if (!row.CanBeSelected) return;
+            if (!row.CanBeSelected || !CanSelect) return;
             Keys modifiers = ModifierKeys;
             if (SelectionMode == SelectionMode.MultiExtended && (modifiers & Keys.Shift) != 0 && anchorRow != null)
             {

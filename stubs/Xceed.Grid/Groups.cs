@@ -57,8 +57,11 @@ namespace Xceed.Grid
                 if (collapsed == value) return;
                 collapsed = value;
                 GridControl?.InvalidateLayout();
+                CollapsedChanged?.Invoke(this, EventArgs.Empty);
             }
         }
+
+        public event EventHandler CollapsedChanged;
 
         public void Expand() => Collapsed = false;
 
@@ -269,14 +272,8 @@ namespace Xceed.Grid
             if (boundList != null) boundList.ListChanged -= OnListChanged;
             boundList = null;
             properties = null;
-            IList list = null;
-            if (dataSource != null)
-            {
-                list = ListBindingHelper.GetList(dataSource, dataMember) as IList;
-                properties = ListBindingHelper.GetListItemProperties(dataSource, dataMember, null);
-                if (list != null && list.Count > 0 && !(list is ITypedList) && (properties == null || properties.Count == 0))
-                    properties = TypeDescriptor.GetProperties(list[0]);
-            }
+            IList list = ResolveList(dataSource, dataMember);
+            properties = ItemProperties(list);
             if (properties != null)
             {
                 foreach (PropertyDescriptor property in properties)
@@ -298,6 +295,41 @@ namespace Xceed.Grid
             LoadRows(list);
             boundList = list as IBindingList;
             if (boundList != null) boundList.ListChanged += OnListChanged;
+        }
+
+        /// <summary>The list a data source stands for: a table's view, a data set's table, or the source itself.</summary>
+        private static IList ResolveList(object source, string member)
+        {
+            if (source == null) return null;
+            object list = source;
+            if (!string.IsNullOrEmpty(member))
+            {
+                if (source is DataSet set && set.Tables.Contains(member)) return set.Tables[member].DefaultView;
+                PropertyDescriptor property = TypeDescriptor.GetProperties(source)[member];
+                if (property != null) list = property.GetValue(source);
+            }
+            else if (source is DataSet set && set.Tables.Count > 0)
+            {
+                return set.Tables[0].DefaultView;
+            }
+            if (list is IListSource listSource) list = listSource.GetList();
+            if (list is IList result) return result;
+            if (list is IEnumerable items) return new ArrayList(items.Cast<object>().ToList());
+            return list == null ? null : new ArrayList { list };
+        }
+
+        /// <summary>The fields of the list's items: a typed list's, the item type's, or the first item's.</summary>
+        private static PropertyDescriptorCollection ItemProperties(IList list)
+        {
+            if (list == null) return null;
+            if (list is ITypedList typed) return typed.GetItemProperties(null);
+            foreach (System.Reflection.PropertyInfo indexer in list.GetType().GetProperties())
+            {
+                System.Reflection.ParameterInfo[] parameters = indexer.GetIndexParameters();
+                if (indexer.Name == "Item" && parameters.Length == 1 && parameters[0].ParameterType == typeof(int) && indexer.PropertyType != typeof(object))
+                    return TypeDescriptor.GetProperties(indexer.PropertyType);
+            }
+            return list.Count > 0 && list[0] != null ? TypeDescriptor.GetProperties(list[0]) : null;
         }
 
         private void LoadRows(IList list)
@@ -483,7 +515,8 @@ namespace Xceed.Grid
                     {
                         foreach (Column column in sortColumns)
                         {
-                            int c = CompareValues(x.row.Cells[column]?.Value, y.row.Cells[column]?.Value);
+                            object a = x.row.Cells[column]?.Value, b = y.row.Cells[column]?.Value;
+                            int c = column.DataComparer != null ? column.DataComparer.Compare(a, b) : CompareValues(a, b);
                             if (c != 0) return column.SortDirection == SortDirection.Descending ? -c : c;
                         }
                         return x.index.CompareTo(y.index);
@@ -503,6 +536,7 @@ namespace Xceed.Grid
                 {
                     BuildGroups(this, ordered, 0, "", collapsedState);
                 }
+                gridControl?.RaiseGroupingUpdated();
             }
             finally
             {
@@ -536,8 +570,11 @@ namespace Xceed.Grid
                 }
                 bucket.Add(row);
             }
-            bool descending = Columns[template.GroupBy]?.SortDirection == SortDirection.Descending;
-            buckets = buckets.OrderBy(b => b.Key, Comparer<object>.Create((a, b) => descending ? -CompareValues(a, b) : CompareValues(a, b))).ToList();
+            Column groupColumn = Columns[template.GroupBy];
+            bool descending = groupColumn?.SortDirection == SortDirection.Descending;
+            IComparer comparer = groupColumn?.DataComparer;
+            Comparison<object> compare = (a, b) => comparer != null ? comparer.Compare(a, b) : CompareValues(a, b);
+            buckets = buckets.OrderBy(b => b.Key, Comparer<object>.Create((a, b) => descending ? -compare(a, b) : compare(a, b))).ToList();
             foreach (KeyValuePair<object, List<DataRow>> bucket in buckets)
             {
                 Group group = template.Instantiate();
