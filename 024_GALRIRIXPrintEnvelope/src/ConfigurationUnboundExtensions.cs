@@ -1,5 +1,4 @@
-using GALRIRIX.Common.DataMap;
-using GALRIRIX.DataMap;
+using OBVEVO.Common.CS.DataMap;
 
 namespace GALRIRIX.PrintEnvelope
 {

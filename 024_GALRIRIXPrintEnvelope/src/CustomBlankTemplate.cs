@@ -152,12 +152,12 @@ namespace GALRIRIX.PrintEnvelope
 			try
 			{
 				// Files with no TypeBlank element fall back to a guess from the page count: two
-				// pages mean Forms, anything else Labels.
+				// pages mean a notice (Notify), anything else an envelope (Letter).
 				_TypeBlank = (ETypeBlank)int.Parse(reader.ReadElementString("TypeBlank"));
 			}
 			catch
 			{
-				_TypeBlank = (_Pages.Count == 2) ? ETypeBlank.Forms : ETypeBlank.Labels;
+				_TypeBlank = (_Pages.Count == 2) ? ETypeBlank.Notify : ETypeBlank.Letter;
 			}
 		}
 

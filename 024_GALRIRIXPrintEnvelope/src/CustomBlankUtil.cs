@@ -1,9 +1,7 @@
 using System.Xml.Serialization;
 
-using GALRIRIX.PrintEnvelope.FieldToString;
 using GALRIRIX.PrintEnvelope.CustomBlank;
 
-using GALRIRIX.PrintEnvelope.Properties;
 
 namespace GALRIRIX.PrintEnvelope
 {

@@ -365,7 +365,7 @@ namespace GALRIRIX.PrintEnvelope
                 // An amount of zero prints as an empty string rather than a formatted zero.
                 if (FeeForShipping != 0)
                 {
-                    return GALRIRIX.Common.StringUtil.FormatCurrency(FeeForShipping);
+                    return OBVEVO.Common.CS.StringUtil.FormatCurrency(FeeForShipping);
                 }
                 else
                 {
@@ -379,7 +379,7 @@ namespace GALRIRIX.PrintEnvelope
             {
                 if (AmountOfCOD != 0)
                 {
-                    return GALRIRIX.Common.StringUtil.FormatCurrency(AmountOfCOD);
+                    return OBVEVO.Common.CS.StringUtil.FormatCurrency(AmountOfCOD);
                 }
                 else
                 {

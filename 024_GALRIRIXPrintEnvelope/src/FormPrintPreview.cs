@@ -10,12 +10,9 @@ using System.Windows.Forms;
 using ICSharpCode.SharpZipLib;
 using ICSharpCode.SharpZipLib.Zip;
 using log4net;
-using Xceed.SmartUI.Controls.DropDownButton;
 using GALRIRIX.PrintEnvelope.CustomBlank;
 using System.Diagnostics;
-using GALRIRIX.Common;
-using GALRIRIX.UpdateChecker;
-using GALRIRIX.PrintEnvelope.CustomBlank.Gfx.Tools;
+using OBVEVO.Common.CS;
 
 namespace GALRIRIX.PrintEnvelope
 {
@@ -1113,7 +1110,7 @@ namespace GALRIRIX.PrintEnvelope
             // snapshot setting is equal. Address data and the printer are not part of the
             // snapshot.
             if (_lastPrintDocument != -1 && _lastSettingsPrint != null && cboxEnvelope.SelectedIndex == _lastPrintDocument && SettingsMatch(settings))
-                printingNow = Alert.YesNo(this, "Выбранные документы с текущими настройками уже были распечатаны, повторить печать?");
+                printingNow = OBVEVO.Common.Alert.YesNo(this, "Выбранные документы с текущими настройками уже были распечатаны, повторить печать?");
             
             if (printingNow)
             {

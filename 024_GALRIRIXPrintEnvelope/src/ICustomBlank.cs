@@ -9,22 +9,10 @@ namespace GALRIRIX.PrintEnvelope
 	/// </summary>
 	public enum ETypeBlank
 	{
-		[GALRIRIX.Common.DataMap.CodeAndDescription("0","Уведомление")]
+		[OBVEVO.Common.CS.DataMap.CodeAndDescription("0","Уведомление")]
 		Notify,
-		[GALRIRIX.Common.DataMap.CodeAndDescription("1","Конверт")]
+		[OBVEVO.Common.CS.DataMap.CodeAndDescription("1","Конверт")]
 		Letter		
 	}
 
-	public interface ICustomBlank
-	{
-		string Name{get;set;}
-		int Width{get;set;}
-		int Height{get;set;}
-		IList Pages{get;}
-		ETypeBlank TypeBlank{get;set;}
-
-		event EventHandler OnChange;
-		PrintEnvelope.CustomBlank.IPageSpecification AddPage(PrintEnvelope.CustomBlank.IPageSpecification page);
-		void RemovePage(PrintEnvelope.CustomBlank.IPageSpecification page);			
-	}	
 }

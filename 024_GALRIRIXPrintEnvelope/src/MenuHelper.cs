@@ -27,14 +27,14 @@ namespace GALRIRIX.PrintEnvelope
 
 		protected void _PopulateMenuItem(SmartItem dropDownMenu, IList actions)
 		{
-			MenuItem menuItem=null;
+			Xceed.SmartUI.Controls.MenuBar.MenuItem menuItem=null;
 			// Every item must be an AddressContact, and entries without an address or index are
 			// skipped.
 			foreach(AddressContact action in actions)
 			{
 				if(action.Address != null && action.Index != null)
 				{
-					menuItem = new MenuItem(action.Type);
+					menuItem = new Xceed.SmartUI.Controls.MenuBar.MenuItem(action.Type);
 					menuItem.Tag = action;
 					menuItem.Enabled = true;
 					// A handler passed in replaces the default, which copies the item text into
@@ -47,7 +47,7 @@ namespace GALRIRIX.PrintEnvelope
 
 		private void menuItem_Click(object sender, SmartItemClickEventArgs e)
 		{
-			MenuItem menuItem = sender as MenuItem;
+			Xceed.SmartUI.Controls.MenuBar.MenuItem menuItem = sender as Xceed.SmartUI.Controls.MenuBar.MenuItem;
 			// Clearing first means the text really changes, and raises TextChanged, even when the
 			// same item is picked again.
 			lnkAddress.Text = "";

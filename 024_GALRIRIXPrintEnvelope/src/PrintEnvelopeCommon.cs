@@ -89,12 +89,6 @@ namespace GALRIRIX.PrintEnvelope
         Index = 2
     }
 
-	public interface IAddressContact
-	{
-        string Address { get; set; }
-		string Index{get;set;}		
-		string Type{get;set;}
-	}
 	
 	public interface IPostLetterFields : ILetterFields
 	{		

@@ -1,5 +1,5 @@
 using System.Drawing.Printing;
-using GALRIRIX.Common.DataMap; // Для атрибутов
+using OBVEVO.Common.CS.DataMap; // Для атрибутов
 
 namespace GALRIRIX.PrintEnvelope
 {	

@@ -10,8 +10,6 @@ using System.Diagnostics;
 using log4net;
 using log4net.Config;
 
-using GALRIRIX.BarcodeLabel;
-using GALRIRIX.Hammers;
 
 namespace GALRIRIX.PrintEnvelope {
     public partial class PrintEnvelopeManager {

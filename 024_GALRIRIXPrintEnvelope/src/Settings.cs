@@ -6,9 +6,7 @@ using System.Text;
 using System.Windows.Forms;
 using Microsoft.Win32;
 using System.Diagnostics;
-using Morpher.Web;
 using log4net;
-using GALRIRIX.Globals;
 using GALRIRIX.PrintEnvelope.CustomBlank;
 
 namespace GALRIRIX.PrintEnvelope

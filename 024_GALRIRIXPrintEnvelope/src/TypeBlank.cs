@@ -1,4 +1,4 @@
-using GALRIRIX.Common.DataMap;
+using OBVEVO.Common.CS.DataMap;
 
 namespace GALRIRIX.PrintEnvelope
 {

@@ -48,7 +48,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 					CreateInstance();
 					return;
 				}
-				GALRIRIX.Common.Alert.Warning(null, "Не удалось инициализировать сервер программы «Печать конвертов!».\r\n" +
+				OBVEVO.Common.Alert.Warning(null, "Не удалось инициализировать сервер программы «Печать конвертов!».\r\n" +
 					"Обратитесь в службу технической поддержки.");
 			}
 		}
@@ -82,7 +82,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 							// are rejected with a warning.
 							if (version < 2100)
 							{
-								GALRIRIX.Common.Alert.Warning(null,"Использование интеграции с данной версией программы «Печать конвертов!» невозможно.\r\n" +
+								OBVEVO.Common.Alert.Warning(null,"Использование интеграции с данной версией программы «Печать конвертов!» невозможно.\r\n" +
 									"Необходимо установить версию не ниже 2.1.");
 								return false;
 							}
@@ -96,7 +96,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 					subKey.Close();
 				}
 			}
-			GALRIRIX.Common.Alert.Warning(null,"Проверьте, что программа «Печать конвертов!» установлена на компьютере.");
+			OBVEVO.Common.Alert.Warning(null,"Проверьте, что программа «Печать конвертов!» установлена на компьютере.");
 			return false;
 		
 		}
@@ -125,7 +125,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 			catch (Exception e)
 			{
 				log.Error(e);
-				GALRIRIX.Common.Alert.Warning(null, "Не удалось подключиться к серверу программы «Печать конвертов!».");
+				OBVEVO.Common.Alert.Warning(null, "Не удалось подключиться к серверу программы «Печать конвертов!».");
 			}
 		}
 
@@ -226,7 +226,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 				if (!m_mutexInvoke.WaitOne(1000, true))
 				{
 					string s = m_InvokingMethod == null ? "?": m_InvokingMethod;
-					GALRIRIX.Common.Alert.Warning(null, string.Format(
+					OBVEVO.Common.Alert.Warning(null, string.Format(
 						"Предыдущий вызов «Печать конвертов!» ({0}) ещё не завершён!", s));
 					return null;
 				}
@@ -253,7 +253,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 				log.ErrorFormat("catch exception on PEP.{0}", nameMetod); 
 				log.Error("can not invoke PEP method", e);
 				DisposeInstance();
-				GALRIRIX.Common.Alert.Error(
+				OBVEVO.Common.Alert.Error(
 					null, "Ошибка при вызове метода COM-объекта «Печать конвертов!»", e);
 				return null;
 			}

@@ -73,7 +73,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 			m_Client.type = null;
 			if (!IsUnknownNameException(ex))
 			{
-				GALRIRIX.Common.Alert.Error(owner, 
+				OBVEVO.Common.Alert.Error(owner, 
 					"Будет произведена попытка переподключения к серверу программы «Печать конвертов!»", ex);
 			}
 		}
@@ -94,7 +94,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 					// 2200 is version 2.2 in GetVersion's form; user registers need at least that.
 					if (m_Client.version < 2200)
 					{
-						GALRIRIX.Common.Alert.Warning(owner, "Использование пользовательских реестров невозможно. \r\n" +
+						OBVEVO.Common.Alert.Warning(owner, "Использование пользовательских реестров невозможно. \r\n" +
 							"Необходимо установить версию программы «Печать конвертов!» 2.2");
 						return new string[]{};
 					}
@@ -223,7 +223,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 			bool isUseForm = IsUseFormAsForeground && m_Client.version >= 2200;
 			if (isUseForm)
 				 lastProcessHaveName = m_Client.OpenDummyFormToSetAsForeground();
-			GALRIRIX.Common.WinAPIWrapper.ActivateWindow("Печать конвертов!");
+			OBVEVO.Common.CS.WinAPIWrapper.ActivateWindow("Печать конвертов!");
 			m_Client.SafeLoadDatabase();
 			m_Client.PrintFromXmlEnvelopes(WriteXml(data));
 			if (isUseForm)
@@ -334,18 +334,18 @@ namespace GALRIRIX.PrintEnvelopeAPI
 			switch (warningType)
 			{
 				case 1:
-					GALRIRIX.Common.Alert.Warning(owner, string.Format("{0} \r\n" +
+					OBVEVO.Common.Alert.Warning(owner, string.Format("{0} \r\n" +
 						"База данных программы «Печать конвертов!» отсутствует или некорректна.", 
 						isPrint ? "Реестр не может быть напечатан." : "Пользовательские реестры не могут быть загружены."));
 					break;
 				case 2:
-					GALRIRIX.Common.Alert.Warning(owner, "Ошибка при чтении XML");
+					OBVEVO.Common.Alert.Warning(owner, "Ошибка при чтении XML");
 					break;
 				case 3:
-					GALRIRIX.Common.Alert.Warning(owner, "Не удалось создать объект Word.");
+					OBVEVO.Common.Alert.Warning(owner, "Не удалось создать объект Word.");
 					break;
 				case 4:
-					GALRIRIX.Common.Alert.Warning(owner, "Не найден файл шаблона.");
+					OBVEVO.Common.Alert.Warning(owner, "Не найден файл шаблона.");
 					break;
 				default:
 					break;
@@ -393,10 +393,10 @@ namespace GALRIRIX.PrintEnvelopeAPI
 		{
 			// The dummy form makes the server window come to the front for the import. The flags
 			// set below apply to the import that follows them.
-			GALRIRIX.Common.WinAPIWrapper.ActivateWindow(m_Client.GetMainWindowTitle());
+			OBVEVO.Common.CS.WinAPIWrapper.ActivateWindow(m_Client.GetMainWindowTitle());
 			string lastProcessHaveName = string.Empty;
 			lastProcessHaveName = m_Client.OpenDummyFormToSetAsForeground();
-			GALRIRIX.Common.WinAPIWrapper.ActivateWindow("Печать конвертов!");
+			OBVEVO.Common.CS.WinAPIWrapper.ActivateWindow("Печать конвертов!");
 
 			m_Client.StartBlockerContact(PrintEnvelope._blocker);
 			m_Client.SetUpdateContragents(true);
@@ -414,7 +414,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 			}
 
 			m_Client.CloseDummyFormAndSetAsForeground(lastProcessHaveName);
-			GALRIRIX.Common.WinAPIWrapper.ActivateWindow(m_Client.GetMainWindowTitle());
+			OBVEVO.Common.CS.WinAPIWrapper.ActivateWindow(m_Client.GetMainWindowTitle());
 		}
 
 		public static void UpdateContragentsInPEP(string xml_text)
@@ -484,7 +484,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 		{
 			m_Client.StartBlockerContact(PrintEnvelope._blocker);
 			m_Client.SafeRunApp();
-			GALRIRIX.Common.WinAPIWrapper.ActivateWindow(m_Client.GetMainWindowTitle());
+			OBVEVO.Common.CS.WinAPIWrapper.ActivateWindow(m_Client.GetMainWindowTitle());
 			if (isIncoming)
 			{
 				m_Client.NavigateToIncomings(xml_text);
@@ -494,7 +494,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 				m_Client.NavigateToLetters(xml_text);
 			}
 			
-			GALRIRIX.Common.WinAPIWrapper.ActivateWindow(m_Client.GetMainWindowTitle());
+			OBVEVO.Common.CS.WinAPIWrapper.ActivateWindow(m_Client.GetMainWindowTitle());
 		}
 
 		public static string GetIncomingsInPEP(string incomingDate, string xml_contacts, int position, int maxCol, ref int count)
@@ -556,7 +556,7 @@ namespace GALRIRIX.PrintEnvelopeAPI
 		private static void OpenIncoming(string incomingNumber, string incomingDate, string xml_contacts)
 		{
 			m_Client.OpenDummyFormToSetAsForeground();
-			GALRIRIX.Common.WinAPIWrapper.ActivateWindow("Печать конвертов!");
+			OBVEVO.Common.CS.WinAPIWrapper.ActivateWindow("Печать конвертов!");
 			m_Client.SafeRunApp();
 			// An empty name is passed, so no earlier process is brought back to the front.
 			m_Client.CloseDummyFormAndSetAsForeground(string.Empty);

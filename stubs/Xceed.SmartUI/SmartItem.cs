@@ -34,6 +34,8 @@ namespace Xceed.SmartUI
 
     public delegate void SmartItemClickEventHandler(object sender, SmartItemClickEventArgs e);
 
+    public delegate void SmartItemPaintEventHandler(object sender, SmartItemPaintEventArgs e);
+
     /// <summary>Paint arguments of an item; Bounds is the item's place on its control.</summary>
     public class SmartItemPaintEventArgs : EventArgs
     {
@@ -372,7 +374,11 @@ namespace Xceed.SmartUI
             var e = new SmartItemPaintEventArgs(graphics, Bounds, this);
             PaintBackground(e);
             PaintForeground(e);
+            Paint?.Invoke(this, e);
         }
+
+        /// <summary>Raised after the item has drawn itself, so a handler can draw over it.</summary>
+        public event SmartItemPaintEventHandler Paint;
 
         protected virtual void PaintBackground(SmartItemPaintEventArgs e)
         {

@@ -1,6 +1,6 @@
 using System.Windows.Forms;
 using System.Xml.Serialization;
-using GALRIRIX.Common.DataMap; // Для атрибутов
+using OBVEVO.Common.CS.DataMap; // Для атрибутов
 
 
 namespace GALRIRIX.PrintEnvelope.CustomBlank

@@ -3,9 +3,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Xml.Serialization;
 
-using GALRIRIX.PrintEnvelope.FieldToString;
 
-using Morpher.Api.WebClient;
 namespace GALRIRIX.PrintEnvelope.CustomBlank
 {
     public class FieldSpecificationUtil

@@ -5,9 +5,7 @@ using System.Drawing;
 using System.Collections.Generic;
 using System.Xml.Serialization;
 
-using GALRIRIX.PrintEnvelope.FieldToString;
 
-using Morpher.Api.WebClient;
 
 namespace GALRIRIX.PrintEnvelope.CustomBlank
 {

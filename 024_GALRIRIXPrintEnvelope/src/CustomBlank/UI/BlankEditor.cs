@@ -77,7 +77,7 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
     {
       cbTypeBlank.Items.Clear();
       TypeBlank typeBlank;
-      foreach (string str in GALRIRIX.Common.DataMap.CodeAndDescriptionAttribute.GetCodes(typeof(ETypeBlank)))
+      foreach (string str in OBVEVO.Common.CS.DataMap.CodeAndDescriptionAttribute.GetCodes(typeof(ETypeBlank)))
       {
         typeBlank = new TypeBlank(str);
         cbTypeBlank.Items.Add(typeBlank);

@@ -243,7 +243,7 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
 		/// Метод, выполняющий проверку данных в диалоге.
 		/// </summary>
 		/// <param name="validator">Объект, производящий проверку данных в диалоге.</param>
-		public void ValidateControls(GALRIRIX.Common.ValidationContext validator)
+		public void ValidateControls(OBVEVO.Common.CS.ValidationContext validator)
 		{
 			// An empty path is accepted. A non-empty one must exist under imgPath.
 			if( txtPath.TextLength > 0 )

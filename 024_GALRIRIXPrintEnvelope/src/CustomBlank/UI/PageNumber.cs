@@ -3,7 +3,7 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 
-using GALRIRIX.Common;
+using OBVEVO.Common.CS;
 
 namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
 {

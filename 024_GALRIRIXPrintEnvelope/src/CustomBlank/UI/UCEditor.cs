@@ -7,7 +7,7 @@ using System.Linq;
 using System.Windows.Forms;
 using log4net;
 
-using GALRIRIX.Common;
+using OBVEVO.Common.CS;
 
 namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
 {

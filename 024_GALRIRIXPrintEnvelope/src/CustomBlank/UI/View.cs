@@ -711,8 +711,8 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
         private CheckBox chbPrint;
         private ComboBox cbSelect;
         private Container components;
-        private EnvelopeFields.FieldLines fieldLines1;
-        private EnvelopeFields.FieldProp fieldProp1;
+        private FieldLines fieldLines1;
+        private FieldProp fieldProp1;
         private IFielder _Fielder;
 
         public EnvelopeFieldsProperties()
@@ -815,8 +815,8 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
             this.chbPrint = new CheckBox();
             this.btnClone = new Button();
             this.btnDelete = new Button();
-            this.fieldProp1 = new EnvelopeFields.FieldProp();
-            this.fieldLines1 = new EnvelopeFields.FieldLines();
+            this.fieldProp1 = new FieldProp();
+            this.fieldLines1 = new FieldLines();
             base.SuspendLayout();
             this.cbSelect.Anchor = AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right;
             this.cbSelect.DropDownStyle = ComboBoxStyle.DropDownList;
