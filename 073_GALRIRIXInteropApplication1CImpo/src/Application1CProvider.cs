@@ -123,12 +123,12 @@ namespace GALRIRIX.Interop.Application1C.Import
         /// <summary>
         /// true если закончен процесс (если нет ошибок)
         /// </summary>
-		protected bool IsEndProcess { get { return ProcArgs.State == State.END; } }
+		protected bool IsEndProcess { get { return ProcArgs.State == State.EndProcess; } }
 
         /// <summary>
         /// true если закончен процесс (с ошибками)
         /// </summary>
-		protected bool HasErrorProcess { get { return ProcArgs.State == State.ERROR; } }
+		protected bool HasErrorProcess { get { return ProcArgs.State == State.ErrorProcess; } }
 
         /// <summary>
         /// true если 1С открыто

@@ -384,10 +384,10 @@ namespace GALRIRIX.Interop.Application1C.Import
 		{
 			if(ThreadCanceled)
 			{
-				// Acts only when the cancel was confirmed. CANCEL is recorded after Close has
+				// Acts only when the cancel was confirmed. CancelProcess is recorded after Close has
 				// returned.
 				Close();
-				ProcArgs.State = State.CANCEL;
+				ProcArgs.State = State.CancelProcess;
 			}
 		}
 		public override void Cancel( Form form )

@@ -3,7 +3,7 @@ namespace GALRIRIX.Interop.Application1C.Interfaces.MetadataInterfaces
 	/// <summary>
 	/// Summary description for IMetadataEnum.
 	/// </summary>
-	public interface IMetadataEnum
+	public interface IMetadataEnum : IUpdate
 	{
 		/// <summary>
 		/// Metadata enumeration.

@@ -3,7 +3,7 @@ namespace GALRIRIX.Interop.Application1C.Interfaces.MetadataInterfaces
 	/// <summary>
 	/// Summary description for IMetadataItemEnum.
 	/// </summary>
-	public interface IMetadataItemEnum
+	public interface IMetadataItemEnum : IUpdate
 	{
 		/// <summary>
 		/// Enumeration item metadata.

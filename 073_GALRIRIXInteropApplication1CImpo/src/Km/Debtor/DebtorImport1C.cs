@@ -52,7 +52,7 @@ namespace GALRIRIX.Interop.Application1C.Import.Km.Debtor
             KmItemDebtorDebt kmItemDerDebt = null;
 			while(_itogi.GetSubconto(1))
 			{
-				if (refCoAgent.FindByCode(_itogi.Subconto().Code))
+				if (refCoAgent.FindByCode(_itogi.Subconto().Code, 0))
 				{
 					if(Interrupt)
 						return;

@@ -62,7 +62,7 @@ namespace GALRIRIX.Interop.Application1C.Import.Km.Material
 			// found in the reference is skipped and adds nothing.
 			while(_itogi.GetSubconto(1))
 			{
-				if (refMaterial.FindByCode(_itogi.Subconto().Code))
+				if (refMaterial.FindByCode(_itogi.Subconto().Code, 0))
 				{
 					if(Interrupt)
 						return;
