@@ -1,12 +1,19 @@
 using System;
 
 using OBVEVO.Common.CS.BLL;
-using OBVEVO.Common.CS.System.Serialization;
 using GALRIRIX.Economic.Import;
 
 
 namespace GALRIRIX.Economic.Objects
 {
+    /// <summary>
+    /// An economic object the estate and account imports handle: a noted, grouped item that can
+    /// be edited and deleted. Mock.ObjectItem and the host's items implement it.
+    /// </summary>
+    public interface IObject : IEconomicItem, INoteable, IDeleteable, IEditable, IGroupName
+    {
+    }
+
     /// <summary>
     /// A bank account transaction; the preview tells income from expense by its concrete type.
     /// </summary>

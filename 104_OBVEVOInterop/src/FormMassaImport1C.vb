@@ -54,7 +54,7 @@ Public Class FormMassaImport1C
         FillAssetGroup()
         ' The 1C group list is enabled only for fixed assets; disabling it clears its selection
         ' through EventCheckEnable.
-        ComboBox1cGroup.Enabled = myKmForImport = KmImport.typeKM.Fixed
+        ComboBox1cGroup.Enabled = myKmForImport = KmImport.typeKM.OS
         btnOk.Enabled = ValidateOk()
     End Sub
 
@@ -81,13 +81,13 @@ Public Class FormMassaImport1C
             myKmForImport = TypeKmForImport()
             Dim igId As SystemItemGroups
             Select Case myKmForImport
-                Case KmImport.typeKM.Fixed
+                Case KmImport.typeKM.OS
                     igId = SystemItemGroups.CostItems
-                Case KmImport.typeKM.Drift
+                Case KmImport.typeKM.Material
                     igId = SystemItemGroups.Material
                 Case KmImport.typeKM.Money
                     igId = SystemItemGroups.Cash
-                Case KmImport.typeKM.Build
+                Case KmImport.typeKM.WorkInProcess
                     igId = SystemItemGroups.Othert
                 Case KmImport.typeKM.NDS
                     igId = SystemItemGroups.NDS
@@ -145,24 +145,24 @@ Public Class FormMassaImport1C
     End Property
 
     Public Function TypeKmForImport() As KmImport.typeKM
-        If ComboBoxKmImport.SelectedIndex < 0 Then Return KmImport.typeKM.All
+        If ComboBoxKmImport.SelectedIndex < 0 Then Return KmImport.typeKM.None
         ' Matching is by display text, so these strings must stay identical to the designer's item
         ' list.
         Select Case CType(ComboBoxKmImport.SelectedItem, String)
             Case "Основные средства"
-                Return KmImport.typeKM.Fixed
+                Return KmImport.typeKM.OS
             Case "Незавершенное строительство"
-                Return KmImport.typeKM.Build
+                Return KmImport.typeKM.WorkInProcess
             Case "Материалы"
-                Return KmImport.typeKM.Drift
+                Return KmImport.typeKM.Material
             Case "Денежные средства"
                 Return KmImport.typeKM.Money
             Case "Дебиторская задолженность"
-                Return KmImport.typeKM.Debitors
+                Return KmImport.typeKM.DebtorDepts
             Case "НДС (Налог на добавленную стоимость)"
                 Return KmImport.typeKM.NDS
             Case Else
-                Return KmImport.typeKM.All
+                Return KmImport.typeKM.None
         End Select
     End Function
     Public Function SelectItem1cGroup() As KmImport.IEnumItem

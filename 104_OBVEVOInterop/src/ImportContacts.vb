@@ -43,7 +43,7 @@ Public Class ImportContacts
         Return import_settings
     End Function
     Protected Overrides Function ShowDialog(import_settings As ImportSettings) As DialogResult
-        Dim form As New Subjects.Import.WizardFormAMA(import_settings)
+        Dim form As New Subjects.Import.WizardFormGARTARO(import_settings)
         form.m_ConflictResolver = New ConflictResover
         Return form.ShowDialog(_owner_form)
     End Function

@@ -40,15 +40,15 @@ Namespace OBVEVO.Interop
 
             ' The import kind fixes both the document parser and the thread entry point.
             Select Case SelectKmType
-                Case GALRIRIX.KmImport.typeKM.KMfundoc
+                Case GALRIRIX.KmImport.typeKM.OS
                     m_DocParser = New InventoryImport.KmImport.FromExcel.Inventory.OSDocParser(ExcelReader)
                     MyBase.CurrentThread = New System.Threading.Thread(AddressOf Me.OSImport)
 
-                Case GALRIRIX.KmImport.typeKM.KMNDfund
+                Case GALRIRIX.KmImport.typeKM.Material
                     m_DocParser = New InventoryImport.KmImport.FromExcel.Inventory.MaterialDocParser(ExcelReader)
                     MyBase.CurrentThread = New System.Threading.Thread(AddressOf Me.MaterialImport)
 
-                Case GALRIRIX.KmImport.typeKM.Deptor
+                Case GALRIRIX.KmImport.typeKM.DebtorDepts
                     m_DocParser = New InventoryImport.KmImport.FromExcel.Inventory.DeptorsDebtsDocParser(ExcelReader)
                     MyBase.CurrentThread = New System.Threading.Thread(AddressOf Me.DeptorsDebtsImport)
 

@@ -102,11 +102,11 @@ Namespace OBVEVO.Interop
                             SetImportData(Frm.TypeKmForImport)
                             Select Case Frm.TypeKmForImport
                                 Case typeKM.OS : ImportOS(Frm.SelectItem1cGroup)
-                                Case typeKM.CashMoney : ImportCashMoney()
+                                Case typeKM.Money : ImportCashMoney()
                                 Case typeKM.Material : NalDS()
-                                Case typeKM.WorkInProc : WorkInProc()
-                                Case typeKM.BadDept : ImportNDS()
-                                Case typeKM.DeptorsDebts : DeptorsDebts()
+                                Case typeKM.WorkInProcess : WorkInProc()
+                                Case typeKM.NDS : ImportNDS()
+                                Case typeKM.DebtorDepts : DeptorsDebts()
                                 Case Else : Alert.NotImplemented()
                             End Select
                         Catch ex As Exception
@@ -150,12 +150,12 @@ Namespace OBVEVO.Interop
         ''' </summary>
         Public Sub SetImportData(ByVal item As typeKM)
             Select Case item
-                Case typeKM.DeptorsDebts : Me.engine = New DebtorDeptsImport1C
+                Case typeKM.DebtorDepts : Me.engine = New DebtorDeptsImport1C
                 Case typeKM.Material : Me.engine = New MaterialImport1C
                 Case typeKM.OS : Me.engine = New OSImport1C
-                Case typeKM.BadDept : Me.engine = New NDSImport1C
-                Case typeKM.WorkInProc : Me.engine = New WorkInProcImport1C
-                Case typeKM.CashMoney : Me.engine = New BankMoneyImport1C
+                Case typeKM.NDS : Me.engine = New NDSImport1C
+                Case typeKM.WorkInProcess : Me.engine = New WorkInProcImport1C
+                Case typeKM.Money : Me.engine = New BankMoneyImport1C
                 Case Else : Throw New ApplicationException("System error: not supported import argument")
             End Select
         End Sub

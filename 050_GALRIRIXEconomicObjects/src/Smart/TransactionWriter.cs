@@ -8,7 +8,6 @@ using GALRIRIX.Economic.Import;
 using GALRIRIX.Economic.Objects.Massa;
 using OBVEVO.Common.CS.BLL;
 using OBVEVO.Common.CS;
-using OBVEVO.Common.CS.Data;
 using OBVEVO.Common.CS.UI;
 
 

@@ -17,7 +17,7 @@ Public Class ImportAssetsForm
     Private _assetGroupCount As Integer
     Private _assetGroupList As New ArrayList
     Private _itemGroupDS As ItemGroupDS        ' для группы объектов конкурсной массы
-    Private _formType As typeKM = typeKM.UNDEFINED
+    Private _formType As typeKM = typeKM.None
 #End Region
     ''' <param name="createdGroupId">Guid последнего созданного (импортированного) дела</param>
     Public Sub New(ByVal createdGroupId As Guid)
@@ -43,18 +43,18 @@ Public Class ImportAssetsForm
 
     Public Sub RefreshAssetGroups()
         ' Returns early when the form type has not changed, so choosing the same form again keeps
-        ' the user's group choice. _formType starts as UNDEFINED, so the first call with no form
+        ' the user's group choice. _formType starts as None, so the first call with no form
         ' chosen changes nothing.
         If _formType = TypeKmForImport Then Return
         _formType = TypeKmForImport
 
         Dim parentGroup As DBCommon.SystemItemGroups
         Select Case _formType
-            Case typeKM.ABSTRACT_23 'форма №23
+            Case typeKM.OS 'форма №23
                 parentGroup = DBCommon.SystemItemGroups.ABSTRACT_UO
-            Case typeKM.ABSTRACT_31 'форма №31
+            Case typeKM.Material 'форма №31
                 parentGroup = DBCommon.SystemItemGroups.STOCKLISTTMZ
-            Case typeKM.ABSTRACT_24 'форма №24
+            Case typeKM.DebtorDepts 'форма №24
                 parentGroup = DBCommon.SystemItemGroups.PAYMENT_GROUP
             Case Else 'при любом другом значении enum TypeKM
                 ComboBoxAssetGroup.Enabled = False
@@ -132,20 +132,20 @@ Public Class ImportAssetsForm
 
     Public ReadOnly Property TypeKmForImport() As typeKM
         Get
-            ' With no form chosen this yields UNDEFINED, which makes RefreshAssetGroups disable
+            ' With no form chosen this yields None, which makes RefreshAssetGroups disable
             ' the group box.
-            If ComboBoxDocumentType.SelectedIndex < 0 Then Return typeKM.UNDEFINED
+            If ComboBoxDocumentType.SelectedIndex < 0 Then Return typeKM.None
             ' Matching is done by display text, so each constant serves as both the list label and
             ' the key for its type.
             Select Case CStr(ComboBoxDocumentType.SelectedItem)
                 Case FORMNAME_23
-                    Return typeKM.ABSTRACT_23
+                    Return typeKM.OS
                 Case FORMNAME_24
-                    Return typeKM.ABSTRACT_24
+                    Return typeKM.DebtorDepts
                 Case FORMNAME_31
-                    Return typeKM.ABSTRACT_31
+                    Return typeKM.Material
                 Case Else
-                    Return typeKM.UNDEFINED
+                    Return typeKM.None
             End Select
         End Get
     End Property

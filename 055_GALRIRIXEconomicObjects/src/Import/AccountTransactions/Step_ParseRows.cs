@@ -46,7 +46,7 @@ namespace GALRIRIX.Economic.Objects.Import.AccountTransactions
         {
             original_row = orow;
             column_values_map = cvmap;
-            status = Status.none;
+            status = Status.isUndefined;
             // The type has to be known before any parser runs, because the parsers write into the
             // created instance.
             type = GetItemType(orow, settings.columns, cvmap, typeof(GALRIRIX.Economic.Objects.AccountTransactions.Income));

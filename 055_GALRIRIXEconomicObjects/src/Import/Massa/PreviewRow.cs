@@ -108,7 +108,7 @@ namespace GALRIRIX.Economic.Objects.Import.Massa
         {
             original_row = orow;
             column_values_map = cvmap;
-            status = Status.New;
+            status = Status.isUndefined;
             // The type is read from the static ColumnFormat.TypeMassa that WizardForm set, and
             // must implement IMassa and INoteable.
             type = ColumnFormat.TypeMassa;
