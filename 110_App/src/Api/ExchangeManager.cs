@@ -1631,13 +1631,13 @@ namespace Api
 			// Kept in a field because OnItemsReady and OnDocumentsFound use it during the sync. It
 			// is reset to null once the export is finished.
 			this._exporter = new ExposureExporter(procedureInfo);
-			ExposureSyncer syncer = new ExposureSyncer(this._exporter, this.DatamartClient);
+			gartaro.datamart.Обмен_данных_экспозиции_КМ syncer = new gartaro.datamart.Обмен_данных_экспозиции_КМ(this._exporter, this.DatamartClient);
 			try
 			{
 				this.Subscribe(this._exporter);
 				this.Subscribe(syncer);
 				this.LogInfoFormat(StringTable.LocalText460(), number, procedureInfo.DebtorInfo.ShortName);
-				syncer.Synchronize(this._exporter.GetCaption());
+				syncer.Синхронизировать_объекты_КМ_на_экспозицию(this._exporter.GetCaption());
 				this.SyncAccessFlags(this._exporter.GetCaption(), procedureInfo.ManProcID);
 				this.LogInfo(StringTable.LocalText461());
 			}
@@ -1705,7 +1705,7 @@ namespace Api
 			{
 				try
 				{
-					digest = this.DatamartClient.GetPropertyDigest(procedure, lastId, 100);
+					digest = this.DatamartClient.GetExposureAssetDigestsOrderedBy_ID_Object(procedure, lastId, 100);
 				}
 				catch
 				{
@@ -1809,16 +1809,16 @@ namespace Api
 			exporter.AddIncompleteItemListener(new Action<gartaro.datamart.ОбъектКМ_для_экспозиции>(this.OnIncompleteItem));
 		}
 
-		private void Subscribe(ExposureSyncer syncer)
+		private void Subscribe(gartaro.datamart.Обмен_данных_экспозиции_КМ syncer)
 		{
-			syncer.AddProgressChanged(new ExposureSyncer.ProgressHandler(this.OnProgress));
-			syncer.AddCountChanged(new ExposureSyncer.CountHandler(this.OnCountChanged));
-			syncer.AddTotalChanged(new ExposureSyncer.TotalHandler(this.OnTotalChanged));
-			syncer.AddItemsReady(new ExposureSyncer.ItemsReadyHandler(this.OnItemsReady));
-			syncer.AddDocumentLoaded(new ExposureSyncer.DocumentLoadedHandler(this.OnDocumentLoaded));
-			syncer.AddItemSaved(new ExposureSyncer.ItemSavedHandler(this.OnItemSaved));
-			syncer.AddDocumentsFound(new ExposureSyncer.DocumentsFoundHandler(this.OnDocumentsFound));
-			syncer.AddBatchCompleted(new ExposureSyncer.BatchCompletedHandler(this.OnBatchCompleted));
+			syncer.on_Запрос_объектов_с_витрины += this.OnProgress;
+			syncer.on_Получены_объекты_с_витрины += this.OnCountChanged;
+			syncer.on_Отправка_информация_об_объектах_на_витрину += this.OnTotalChanged;
+			syncer.on_Отправлена_информация_об_объектах_на_витрину += this.OnItemsReady;
+			syncer.on_Отправка_документа_на_витрину += this.OnDocumentLoaded;
+			syncer.on_Отправлен_документ_на_витрину += this.OnItemSaved;
+			syncer.on_Отправка_списка_документов_для_удаления_с_витрины += this.OnDocumentsFound;
+			syncer.on_Отправлен_список_документов_для_удаления_с_витрины += this.OnBatchCompleted;
 		}
 
 		private void Unsubscribe(ExposureExporter exporter)
@@ -1836,20 +1836,20 @@ namespace Api
 			}
 		}
 
-		private void Unsubscribe(ExposureSyncer syncer)
+		private void Unsubscribe(gartaro.datamart.Обмен_данных_экспозиции_КМ syncer)
 		{
 			try
 			{
 				if (syncer != null)
 				{
-					syncer.RemoveProgressChanged(new ExposureSyncer.ProgressHandler(this.OnProgress));
-					syncer.RemoveCountChanged(new ExposureSyncer.CountHandler(this.OnCountChanged));
-					syncer.RemoveTotalChanged(new ExposureSyncer.TotalHandler(this.OnTotalChanged));
-					syncer.RemoveItemsReady(new ExposureSyncer.ItemsReadyHandler(this.OnItemsReady));
-					syncer.RemoveDocumentLoaded(new ExposureSyncer.DocumentLoadedHandler(this.OnDocumentLoaded));
-					syncer.RemoveItemSaved(new ExposureSyncer.ItemSavedHandler(this.OnItemSaved));
-					syncer.RemoveDocumentsFound(new ExposureSyncer.DocumentsFoundHandler(this.OnDocumentsFound));
-					syncer.RemoveBatchCompleted(new ExposureSyncer.BatchCompletedHandler(this.OnBatchCompleted));
+					syncer.on_Запрос_объектов_с_витрины -= this.OnProgress;
+					syncer.on_Получены_объекты_с_витрины -= this.OnCountChanged;
+					syncer.on_Отправка_информация_об_объектах_на_витрину -= this.OnTotalChanged;
+					syncer.on_Отправлена_информация_об_объектах_на_витрину -= this.OnItemsReady;
+					syncer.on_Отправка_документа_на_витрину -= this.OnDocumentLoaded;
+					syncer.on_Отправлен_документ_на_витрину -= this.OnItemSaved;
+					syncer.on_Отправка_списка_документов_для_удаления_с_витрины -= this.OnDocumentsFound;
+					syncer.on_Отправлен_список_документов_для_удаления_с_витрины -= this.OnBatchCompleted;
 				}
 			}
 			catch

@@ -511,7 +511,7 @@ namespace DataAccess
 			}
 		}
 
-		public static global::DataSync.ItemsForBiddingDataSet.ListingDataTable FetchDetailsTable(global::System.Guid id)
+		public static global::DataSync.ItemsForBiddingDS.ListingDataTable FetchDetailsTable(global::System.Guid id)
 		{
 			try
 			{
@@ -533,7 +533,7 @@ namespace DataAccess
 			}
 		}
 
-		public static void SaveDetails(global::DataSync.ItemsForBiddingDataSet.ListingDataTable table)
+		public static void SaveDetails(global::DataSync.ItemsForBiddingDS.ListingDataTable table)
 		{
 			global::System.Data.IDbTransaction transaction = null;
 			try
@@ -557,7 +557,7 @@ namespace DataAccess
 			}
 		}
 
-		public static void SaveDetailsInTransaction(global::DataSync.ItemsForBiddingDataSet.ListingDataTable table, global::System.Data.IDbTransaction transaction)
+		public static void SaveDetailsInTransaction(global::DataSync.ItemsForBiddingDS.ListingDataTable table, global::System.Data.IDbTransaction transaction)
 		{
 			try
 			{
@@ -677,7 +677,7 @@ namespace DataAccess
 			}
 		}
 
-		public static global::DataSync.ItemsForBiddingDataSet FetchMappedById(global::System.Guid id)
+		public static global::DataSync.ItemsForBiddingDS FetchMappedById(global::System.Guid id)
 		{
 			try
 			{

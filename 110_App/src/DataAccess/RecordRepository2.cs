@@ -1089,7 +1089,7 @@ namespace DataAccess
             }
         }
 
-        public static ItemsForBiddingDataSet LoadMappedSet(Guid id)
+        public static ItemsForBiddingDS LoadMappedSet(Guid id)
         {
             try
             {
@@ -1110,7 +1110,7 @@ namespace DataAccess
             }
         }
 
-        public static ItemsForBiddingDataSet.OptionDataTable LoadFirstMappedRow(Guid id)
+        public static ItemsForBiddingDS.OptionDataTable LoadFirstMappedRow(Guid id)
         {
             try
             {
@@ -1135,7 +1135,7 @@ namespace DataAccess
         /// Saves modified rows of the table's whole DataSet in a transaction of its own. It returns
         /// early, without a transaction, when nothing is modified.
         /// </summary>
-        public static void SaveRow(ItemsForBiddingDataSet.OptionDataTable table)
+        public static void SaveRow(ItemsForBiddingDS.OptionDataTable table)
         {
             IDbTransaction transaction = null;
             try
@@ -1163,7 +1163,7 @@ namespace DataAccess
         /// Only Modified rows are sent. Added and deleted rows in the dataset are ignored. The rows
         /// of the table are not marked accepted here, because the update runs on a copy.
         /// </summary>
-        public static void SaveRowWithTransaction(ItemsForBiddingDataSet.OptionDataTable table, IDbTransaction transaction)
+        public static void SaveRowWithTransaction(ItemsForBiddingDS.OptionDataTable table, IDbTransaction transaction)
         {
             try
             {

@@ -59,7 +59,7 @@ namespace App.Bridge
     public string SerializeSettings()
     {
       JavaScriptSerializer serializer = new JavaScriptSerializer();
-      WebDocumentStatisticsInstance.Settings.UpdateBackgroundColor(WebDocumentStatisticsInstance);
+      WebDocumentStatisticsInstance.Settings.FixBackgroundColor(WebDocumentStatisticsInstance);
       return serializer.Serialize(WebDocumentStatisticsInstance.Settings);
     }
   }

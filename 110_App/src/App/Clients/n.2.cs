@@ -187,7 +187,7 @@ namespace App.Calendar2 {
                 manager_for_auth = this.ВыполнитьКлиентскуюЗащитуВЕФРСБ(pobisTransferId);
             }
             try {
-                clientФСГРСДеятельностиВЕС.Authorize(userAgent, requestDomain, manager_for_auth, null);
+                clientФСГРСДеятельностиВЕС.Auth(userAgent, requestDomain, manager_for_auth, null);
             } catch (Client.Exception exception) {
                 String responseBodyError = string.Format(
                     StringTable.bdf(),
@@ -240,7 +240,7 @@ namespace App.Calendar2 {
                 throw new ArgumentNullException(StringTable.bdF());
             }
             Client.Manager_for_auth manager_for_auth = this.ВыполнитьКлиентскуюЗащитуВЕФРСБ(pobisTransferId);
-            client.Authorize(userAgent, requestDomain, manager_for_auth, null);
+            client.Auth(userAgent, requestDomain, manager_for_auth, null);
         }
 
         public Boolean HasCompleteAuth(Guid transferId) {
@@ -287,11 +287,11 @@ namespace App.Calendar2 {
             String secret = identity.Secret;
             String kind = identity.Kind;
             this.ОповеститьОбОбновлении(id, kind);
-            client.Authorize(id, secret, kind);
+            client.Auth(id, secret, kind);
         }
 
         private Boolean ИнициализацияКлиентаПройденаУспешно(Client client) {
-            return (null != client) && !String.IsNullOrEmpty(client.AuthToken);
+            return (null != client) && !String.IsNullOrEmpty(client.access_token);
         }
 
         private Client.Manager_for_auth ВыполнитьКлиентскуюЗащитуВЕФРСБ(Guid номерТранзакции) {

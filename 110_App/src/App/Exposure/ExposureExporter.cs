@@ -14,6 +14,7 @@ using CreditorRegistry;
 using DataAccess;
 using DataSync;
 using Newtonsoft.Json;
+using OBVEVO.Data;
 using OBVEVO.DataExchange;
 using OBVEVO.Domain.ItemInfo;
 using gartaro.datamart;
@@ -21,7 +22,7 @@ using log4net;
 
 namespace App.Exposure
 {
-    internal class ExposureExporter : IExposureBuilder, IObjectLookup
+    internal class ExposureExporter : IИсточник_имущества_в_LORDATEC_для_экспозиции2
     {
         /// <summary>
         /// 20 MB is 20 × 1024 × 1024 = 20971520 bytes. Files larger than this are neither listed
@@ -101,7 +102,7 @@ namespace App.Exposure
             return ПроцедураНадДолжником;
         }
 
-        public Документ_для_экспозиции_на_загрузку BuildDocument(gartaro.datamart.Процедура_над_должником procHelper, string objId, string fileName)
+        public Документ_для_экспозиции_на_загрузку Подготовить_документ_для_загрузки(gartaro.datamart.Процедура_над_должником procHelper, string objId, string fileName)
         {
             gartaro.datamart.Документ_для_экспозиции_на_загрузку result = new gartaro.datamart.Документ_для_экспозиции_на_загрузку
             {
@@ -165,7 +166,7 @@ namespace App.Exposure
         /// <param name="procHelper"></param>
         /// <param name="ID_Objects"></param>
         /// <returns></returns>
-        public List<gartaro.datamart.ОбъектКМ_для_экспозиции> BuildObjects(gartaro.datamart.Процедура_над_должником procHelper, IList<string> ID_Objects)
+        public List<gartaro.datamart.ОбъектКМ_для_экспозиции> Получить_объекты_КМ(gartaro.datamart.Процедура_над_должником procHelper, IList<string> ID_Objects)
         {
             if (ПроцедураНадДолжником != procHelper)
             {
@@ -257,12 +258,12 @@ namespace App.Exposure
             }
         }
 
-        IEnumerator<ОбъектКМ_для_экспозиции_digest> IObjectLookup.EnumerateObjects(Процедура_над_должником procHelper)
+        public IEnumerator<ОбъектКМ_для_экспозиции_digest> Читать_все_объекты_КМ(Процедура_над_должником procHelper)
         {
             return EnumerateDigests(procHelper);
         }
 
-        gartaro.datamart.ОбъектКМ_для_экспозиции IObjectLookup.FindObject(gartaro.datamart.Процедура_над_должником procHelper, string ID_Object)
+        public gartaro.datamart.ОбъектКМ_для_экспозиции Получить_объект_КМ(gartaro.datamart.Процедура_над_должником procHelper, string ID_Object)
         {
             return FindExposureObject(procHelper, ID_Object);
         }
@@ -320,24 +321,24 @@ namespace App.Exposure
 
         private List<ОбъектКМ_для_экспозиции> ПолучитьОбъектыКМ()
         {
-            ItemsForBiddingDataSet cList = RecordRepository2.LoadMappedSet(ManProcId);
-            ItemsForBiddingDataSet buList = OrderDataAccess.FetchMappedById(ManProcId);
+            ItemsForBiddingDS cList = RecordRepository2.LoadMappedSet(ManProcId);
+            ItemsForBiddingDS buList = OrderDataAccess.FetchMappedById(ManProcId);
 
-            IEnumerable<ItemsForBiddingDataSet.ItemsRow> allBiddings = null;
+            IEnumerable<ItemsForBiddingDS.ItemsForBiddingRow> allBiddings = null;
             // The two sources are merged and ordered by ItemKey, so "Без наименования" numbering
             // follows a stable key order. When both sources are empty, the method returns an empty
             // list without building anything.
-            if (cList.ItemsTable.Rows.Count > 0 && buList.ItemsTable.Rows.Count > 0)
+            if (cList.ItemsForBidding.Rows.Count > 0 && buList.ItemsForBidding.Rows.Count > 0)
             {
-                allBiddings = cList.ItemsTable.Concat(buList.ItemsTable).OrderBy(d => d.ItemKey);
+                allBiddings = cList.ItemsForBidding.Concat(buList.ItemsForBidding).OrderBy(d => d.item_id);
             }
-            else if (cList.ItemsTable.Rows.Count > 0)
+            else if (cList.ItemsForBidding.Rows.Count > 0)
             {
-                allBiddings = cList.ItemsTable.OrderBy(d => d.ItemKey);
+                allBiddings = cList.ItemsForBidding.OrderBy(d => d.item_id);
             }
-            else if (buList.ItemsTable.Rows.Count > 0)
+            else if (buList.ItemsForBidding.Rows.Count > 0)
             {
-                allBiddings = buList.ItemsTable.OrderBy(d => d.ItemKey);
+                allBiddings = buList.ItemsForBidding.OrderBy(d => d.item_id);
             }
             else
             {
@@ -356,11 +357,11 @@ namespace App.Exposure
                 if (exposureBiddingObj.Круг_лиц_с_доступом.ToAll || exposureBiddingObj.Круг_лиц_с_доступом.ToSelectedPro)
                 {
                     // A locked item passes only when it has a Reference.
-                    if (!item.Locked || !string.IsNullOrEmpty(item.Reference))
+                    if (!item.is_debtor_debt || !string.IsNullOrEmpty(item.debitor_inn))
                     {
-                        if (Родители.ContainsKey(item.ListingKey))
+                        if (Родители.ContainsKey(item.group_id))
                         {
-                            Guid Parent = Родители[item.ListingKey];
+                            Guid Parent = Родители[item.group_id];
                             // Categories are compared through their parent group, so subcategories
                             // of VAT and cash are skipped too. A category missing from Родители is
                             // not skipped here.
@@ -397,34 +398,34 @@ namespace App.Exposure
         #region ЗаполнениеОписанияЛотов
 
         // ЗаполнитьЗначенияПоУмолчанию
-        private void ЗаполнитьЗначенияПоУмолчанию(ItemsForBiddingDataSet.ItemsRow row, gartaro.datamart.ОбъектКМ_для_экспозиции exposureBiddingObj)
+        private void ЗаполнитьЗначенияПоУмолчанию(ItemsForBiddingDS.ItemsForBiddingRow row, gartaro.datamart.ОбъектКМ_для_экспозиции exposureBiddingObj)
         {
-            exposureBiddingObj.ID_Object = row.ItemKey.ToString();
+            exposureBiddingObj.ID_Object = row.item_id.ToString();
 
 
-            if (!string.IsNullOrEmpty(row.Notes))
+            if (!string.IsNullOrEmpty(row.fedresurs_class_json))
             {
                 // A Notes value that is not valid JSON throws here and stops the whole
                 // enumeration. This parse has no catch, unlike the address parse below.
-                exposureBiddingObj.КлассификацияЕФРСБ = JsonConvert.DeserializeObject<List<Efrsb_property_class>>(row.Notes);
+                exposureBiddingObj.КлассификацияЕФРСБ = JsonConvert.DeserializeObject<List<Efrsb_property_class>>(row.fedresurs_class_json);
             }
 
             // A locked row takes its address from Status. An unlocked row takes it from the JSON
             // in Code.
-            if (row.Locked)
+            if (row.is_debtor_debt)
             {
-                if (!string.IsNullOrEmpty(row.Status))
+                if (!string.IsNullOrEmpty(row.debitor_address))
                 {
-                    exposureBiddingObj.Адрес = row.Status;
+                    exposureBiddingObj.Адрес = row.debitor_address;
                 }
             }
             else
             {
-                if (!string.IsNullOrEmpty(row.Code))
+                if (!string.IsNullOrEmpty(row.json))
                 {
                     try
                     {
-                        RealEstateInfo requisites = JsonConvert.DeserializeObject<RealEstateInfo>(row.Code);
+                        RealEstateInfo requisites = JsonConvert.DeserializeObject<RealEstateInfo>(row.json);
                         exposureBiddingObj.Адрес = requisites.Address;
                     }
                     catch
@@ -432,9 +433,9 @@ namespace App.Exposure
                         // НедостатокИнформации makes sure each ItemKey is logged only once. The
                         // description builder parses the same Code and shares this dictionary, so
                         // a bad row produces a single log entry.
-                        if (!НедостатокИнформации.ContainsKey(row.ItemKey))
+                        if (!НедостатокИнформации.ContainsKey(row.item_id))
                         {
-                            НедостатокИнформации.Add(row.ItemKey, false);
+                            НедостатокИнформации.Add(row.item_id, false);
                             string str = РеквизитыОшибки(row);
                             LOG.Error($"{str}");
                         }
@@ -442,20 +443,20 @@ namespace App.Exposure
                 }
             }
 
-            exposureBiddingObj.Категория = BiddingItemCategoriesExtensions.GetNameByValue((BiddingItemCategories)row.Priority);
-            exposureBiddingObj.Краткое_наименование = row.ItemName;
+            exposureBiddingObj.Категория = BiddingItemCategoriesExtensions.GetNameByValue((BiddingItemCategories)row.category_id);
+            exposureBiddingObj.Краткое_наименование = row.name;
             // Locked rows with a 12-character Reference lose their real name and address. They get
             // sequential placeholders instead. The counter is kept for the exporter's lifetime and
             // is never reset, so a second enumeration continues numbering, for example from 4 when
             // the first run used 1 to 3.
-            if (row.Locked && !string.IsNullOrEmpty(row.Reference) && row.Reference.Length == 12)
+            if (row.is_debtor_debt && !string.IsNullOrEmpty(row.debitor_inn) && row.debitor_inn.Length == 12)
             {
                 exposureBiddingObj.Краткое_наименование = string.Format("Без наименования {0}", НомераПоПорядку);
                 exposureBiddingObj.Адрес = string.Empty;
                 НомераПоПорядку++;
             }
 
-            exposureBiddingObj.Стадия = BiddingItemStagesExtensions.GetNameByValue((BiddingItemStages)row.Sequence);
+            exposureBiddingObj.Стадия = BiddingItemStagesExtensions.GetNameByValue((BiddingItemStages)row.bidding_stage_id);
             // ОКАТО is filled before the description, and the completeness check above needs it to
             // be non-empty.
             exposureBiddingObj.ОКАТО = ПолучитьОКАТО(row);
@@ -468,12 +469,12 @@ namespace App.Exposure
         /// </summary>
         /// <param name="row"></param>
         /// <returns></returns>
-        private string РеквизитыОшибки(ItemsForBiddingDataSet.ItemsRow row)
+        private string РеквизитыОшибки(ItemsForBiddingDS.ItemsForBiddingRow row)
         {
             StringBuilder строка = new StringBuilder();
             строка.Append("Объект передан на витрину без заполнения полей, отображаемых в webPP.");
             строка.Append(" Генератор ожидал увидеть информацию по образцу: 'Целый объект - право, не требующее государственной регистрации'.");
-            строка.AppendFormat(" Сведения по объекту взяты из сериализованного реестра. Номер строки в реестре {0}", row.ItemKey);
+            строка.AppendFormat(" Сведения по объекту взяты из сериализованного реестра. Номер строки в реестре {0}", row.item_id);
             return строка.ToString();
         }
 
@@ -504,19 +505,19 @@ namespace App.Exposure
         /// </summary>
         /// <param name="row"></param>
         /// <param name="exposureBiddingObj"></param>
-        private void ЗаполнитьОписаниеЛота(ItemsForBiddingDataSet.ItemsRow row, ОбъектКМ_для_экспозиции exposureBiddingObj)
+        private void ЗаполнитьОписаниеЛота(ItemsForBiddingDS.ItemsForBiddingRow row, ОбъектКМ_для_экспозиции exposureBiddingObj)
         {
             Guid ИндКодКатегории = Guid.Empty;
             // A row with no ListingKey keeps Guid.Empty. It matches no group, so its description
             // stays unset.
-            if (!row.IsListingKeyNull())
+            if (!row.Isgroup_idNull())
             {
                 // A key missing from Родители is used as it is. This lets a group-level key match
                 // the group constants directly.
-                if (Родители.ContainsKey(row.ListingKey))
-                    ИндКодКатегории = Родители[row.ListingKey];
+                if (Родители.ContainsKey(row.group_id))
+                    ИндКодКатегории = Родители[row.group_id];
                 else
-                    ИндКодКатегории = row.ListingKey;
+                    ИндКодКатегории = row.group_id;
             }
 
             // Недвижимость
@@ -551,22 +552,22 @@ namespace App.Exposure
         /// </summary>
         /// <param name="row"></param>
         /// <returns></returns>
-        private string ПолучитьОписаниеНедвижимости(ItemsForBiddingDataSet.ItemsRow row)
+        private string ПолучитьОписаниеНедвижимости(ItemsForBiddingDS.ItemsForBiddingRow row)
         {
             StringBuilder sb = new StringBuilder();
 
-            if (!string.IsNullOrEmpty(row.Code))
+            if (!string.IsNullOrEmpty(row.json))
             {
                 RealEstateInfo requisites = null;
                 try
                 {
-                    requisites = JsonConvert.DeserializeObject<RealEstateInfo>(row.Code);
+                    requisites = JsonConvert.DeserializeObject<RealEstateInfo>(row.json);
                 }
                 catch
                 {
-                    if (!НедостатокИнформации.ContainsKey(row.ItemKey))
+                    if (!НедостатокИнформации.ContainsKey(row.item_id))
                     {
-                        НедостатокИнформации.Add(row.ItemKey, false);
+                        НедостатокИнформации.Add(row.item_id, false);
                         string str = РеквизитыОшибки(row);
                         LOG.Error($"{str}");
                     }
@@ -609,14 +610,14 @@ namespace App.Exposure
         /// </summary>
         /// <param name="row"></param>
         /// <returns></returns>
-        private string ПолучитьОписаниеТранспорта(ItemsForBiddingDataSet.ItemsRow row)
+        private string ПолучитьОписаниеТранспорта(ItemsForBiddingDS.ItemsForBiddingRow row)
         {
             StringBuilder sb = new StringBuilder();
 
-            if (!row.IsWeightNull())
+            if (!row.Ismade_yearNull())
             {
                 // The label and the value of row.Weight are taken as they stand.
-                sb.AppendFormat("Должник ФЛ: {0}", row.Weight);
+                sb.AppendFormat("Должник ФЛ: {0}", row.made_year);
             }
 
             ЗаполнитьОписаниеСредствами(row, sb);
@@ -629,24 +630,24 @@ namespace App.Exposure
         /// </summary>
         /// <param name="row"></param>
         /// <returns></returns>
-        private string ПолучитьОписаниеПрочего(ItemsForBiddingDataSet.ItemsRow row)
+        private string ПолучитьОписаниеПрочего(ItemsForBiddingDS.ItemsForBiddingRow row)
         {
             StringBuilder sb = new StringBuilder();
 
 
-            if (!row.IsWeightNull())
+            if (!row.Ismade_yearNull())
             {
-                sb.AppendFormat("Должник ФЛ: {0}", row.Weight);
+                sb.AppendFormat("Должник ФЛ: {0}", row.made_year);
             }
             // Currency is added only when a price is present, so a currency with no price is never
             // shown.
-            if (row.Minimum > 0)
+            if (row.quantity > 0)
             {
                 if (sb.Length > 0) sb.Append("; ");
-                sb.AppendFormat("Цена предмета сервитута: {0}", row.Minimum);
-                if (!string.IsNullOrEmpty(row.Label))
+                sb.AppendFormat("Цена предмета сервитута: {0}", row.quantity);
+                if (!string.IsNullOrEmpty(row.valuta))
                 {
-                    sb.AppendFormat("; Валюта лота: {0}", row.Label);
+                    sb.AppendFormat("; Валюта лота: {0}", row.valuta);
                 }
             }
 
@@ -660,7 +661,7 @@ namespace App.Exposure
         /// </summary>
         /// <param name="row"></param>
         /// <returns></returns>
-        private string ПолучитьОписаниеВложений(ItemsForBiddingDataSet.ItemsRow row)
+        private string ПолучитьОписаниеВложений(ItemsForBiddingDS.ItemsForBiddingRow row)
         {
             StringBuilder sb = new StringBuilder();
 
@@ -674,19 +675,19 @@ namespace App.Exposure
         /// </summary>
         /// <param name="row"></param>
         /// <returns></returns>
-        private string ПолучитьОписаниеПроизводства(ItemsForBiddingDataSet.ItemsRow row)
+        private string ПолучитьОписаниеПроизводства(ItemsForBiddingDS.ItemsForBiddingRow row)
         {
             StringBuilder sb = new StringBuilder();
 
             // Work-in-progress descriptions omit the shared encumbrance and licence parts, because
             // ЗаполнитьОписаниеСредствами is not called here.
-            if (!row.IsMaximumNull() && row.Maximum > 0)
+            if (!row.Isprice_permanentNull() && row.price_permanent > 0)
             {
-                sb.AppendFormat("Цена предмета сервитута: {0}", TextUtils.FormatDouble(row.Maximum));
+                sb.AppendFormat("Цена предмета сервитута: {0}", TextUtils.FormatDouble(row.price_permanent));
             }
-            if (!row.IsPriceNull() && row.Price > 0)
+            if (!row.Isprice_estimationNull() && row.price_estimation > 0)
             {
-                sb.AppendFormat("{0}Средства должника: {1}", sb.Length > 0 ? "; " : string.Empty, TextUtils.FormatDouble(row.Price));
+                sb.AppendFormat("{0}Средства должника: {1}", sb.Length > 0 ? "; " : string.Empty, TextUtils.FormatDouble(row.price_estimation));
             }
 
             Верхреистр(sb);
@@ -698,24 +699,24 @@ namespace App.Exposure
         /// </summary>
         /// <param name="row"></param>
         /// <param name="sb"></param>
-        private void ЗаполнитьОписаниеСредствами(ItemsForBiddingDataSet.ItemsRow row, StringBuilder sb)
+        private void ЗаполнитьОписаниеСредствами(ItemsForBiddingDS.ItemsForBiddingRow row, StringBuilder sb)
         {
             //Обремнения предмета торгов
-            if (ОбременияПредметовТоргов.ContainsKey(row.ItemKey))
+            if (ОбременияПредметовТоргов.ContainsKey(row.item_id))
             {
                 // A separator is added only when text already exists, so the description never
                 // starts with "; ".
                 if (sb.Length > 0) { sb.Append("; "); }
-                sb.AppendFormat("Обременения предмета торгов: {0}", ОбременияПредметовТоргов[row.ItemKey]);
+                sb.AppendFormat("Обременения предмета торгов: {0}", ОбременияПредметовТоргов[row.item_id]);
             }
 
-            if (!row.IsPriceNull() && row.Price > 0)
+            if (!row.Isprice_estimationNull() && row.price_estimation > 0)
             {
-                sb.AppendFormat("{0}Средства должника: {1}", sb.Length > 0 ? "; " : string.Empty, TextUtils.FormatDouble(row.Price));
+                sb.AppendFormat("{0}Средства должника: {1}", sb.Length > 0 ? "; " : string.Empty, TextUtils.FormatDouble(row.price_estimation));
             }
-            if (!string.IsNullOrEmpty(row.ListingCode))
+            if (!string.IsNullOrEmpty(row.comment))
             {
-                sb.AppendFormat("{0}Обременения, патенты и лицензии: {1}", sb.Length > 0 ? "; " : string.Empty, row.ListingCode);
+                sb.AppendFormat("{0}Обременения, патенты и лицензии: {1}", sb.Length > 0 ? "; " : string.Empty, row.comment);
             }
         }
 
@@ -773,15 +774,15 @@ namespace App.Exposure
         /// </summary>
         /// <param name="row"></param>
         /// <returns></returns>
-        private ExposureRecipients ПолучитьКругЛиц(ItemsForBiddingDataSet.ItemsRow row)
+        private ExposureRecipients ПолучитьКругЛиц(ItemsForBiddingDS.ItemsForBiddingRow row)
         {
             ExposureRecipients present = new ExposureRecipients();
-            present.ToAll = row.Visible;
-            present.ToSelectedPro = row.Featured;
-            if (row.Featured && !string.IsNullOrEmpty(row.Description))
+            present.ToAll = row.recepient_all;
+            present.ToSelectedPro = row.recepient_pro;
+            if (row.recepient_pro && !string.IsNullOrEmpty(row.recepient_pro_json))
             {
                 // A Description that is not valid JSON throws here, and no try block is in place.
-                present.SelectedPro = JsonConvert.DeserializeObject<List<ExposureRecipientPro>>(row.Description);
+                present.SelectedPro = JsonConvert.DeserializeObject<List<ExposureRecipientPro>>(row.recepient_pro_json);
                 if (present.SelectedPro.Count == 0)
                 {
                     present.ToSelectedPro = false;
@@ -790,7 +791,7 @@ namespace App.Exposure
             return present;
         }
 
-        private string ПолучитьОКАТО(ItemsForBiddingDataSet.ItemsRow row)
+        private string ПолучитьОКАТО(ItemsForBiddingDS.ItemsForBiddingRow row)
         {
             string АдресОКАТО = null;
 
@@ -806,11 +807,11 @@ namespace App.Exposure
                 }
             }
 
-            if (!row.IsRankNull())
+            if (!row.Isregion_codeNull())
             {
                 // The code is looked up by the text form of Rank. A Rank with no matching entry
                 // leaves ОКАТО null, which excludes the object.
-                var код = row.Rank.ToString();
+                var код = row.region_code.ToString();
                 if (ОКАТО.ContainsKey(код))
                 {
                     АдресОКАТО = ОКАТО[код];

@@ -20877,5 +20877,6 @@ namespace App.Resources
         public static string localization67 => DecodeString(NotInSources, NotInSources, NotInSources);
         public static string localization68 => DecodeString(NotInSources, NotInSources, NotInSources);
         public static string localization69 => DecodeString(NotInSources, NotInSources, NotInSources);
+        public static string @as() => DecodeString(NotInSources, NotInSources, NotInSources);
     }
 }

@@ -439,8 +439,8 @@ Partial Public Class ItemsForBiddingDS
         End Sub
         
         Public Overloads Function AddItemsForBiddingRow( _
-                    ByVal bidding_stage_id As System.Guid,  _
-                    ByVal category_id As System.Guid,  _
+                    ByVal bidding_stage_id As Integer,  _
+                    ByVal category_id As Integer,  _
                     ByVal comment As String,  _
                     ByVal debitor_address As String,  _
                     ByVal debitor_inn As String,  _
@@ -454,7 +454,7 @@ Partial Public Class ItemsForBiddingDS
                     ByVal price_estimation As Double,  _
                     ByVal price_permanent As Double,  _
                     ByVal quantity As Double,  _
-                    ByVal recepient_all As String,  _
+                    ByVal recepient_all As Boolean,  _
                     ByVal recepient_pro As Boolean,  _
                     ByVal recepient_pro_json As String,  _
                     ByVal region_code As String,  _
@@ -498,9 +498,9 @@ Partial Public Class ItemsForBiddingDS
         End Sub
         
         Private Sub InitClass()
-            Me.columnbidding_stage_id = New System.Data.DataColumn("bidding_stage_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.columnbidding_stage_id = New System.Data.DataColumn("bidding_stage_id", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnbidding_stage_id)
-            Me.columncategory_id = New System.Data.DataColumn("category_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.columncategory_id = New System.Data.DataColumn("category_id", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncategory_id)
             Me.columncomment = New System.Data.DataColumn("comment", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncomment)
@@ -528,7 +528,7 @@ Partial Public Class ItemsForBiddingDS
             Me.Columns.Add(Me.columnprice_permanent)
             Me.columnquantity = New System.Data.DataColumn("quantity", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnquantity)
-            Me.columnrecepient_all = New System.Data.DataColumn("recepient_all", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnrecepient_all = New System.Data.DataColumn("recepient_all", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepient_all)
             Me.columnrecepient_pro = New System.Data.DataColumn("recepient_pro", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepient_pro)
@@ -596,10 +596,10 @@ Partial Public Class ItemsForBiddingDS
             Me.tableItemsForBidding = CType(Me.Table,ItemsForBiddingDataTable)
         End Sub
         
-        Public Property bidding_stage_id() As System.Guid
+        Public Property bidding_stage_id() As Integer
             Get
                 Try 
-                    Return CType(Me(Me.tableItemsForBidding.bidding_stage_idColumn),System.Guid)
+                    Return CType(Me(Me.tableItemsForBidding.bidding_stage_idColumn),Integer)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -609,10 +609,10 @@ Partial Public Class ItemsForBiddingDS
             End Set
         End Property
         
-        Public Property category_id() As System.Guid
+        Public Property category_id() As Integer
             Get
                 Try 
-                    Return CType(Me(Me.tableItemsForBidding.category_idColumn),System.Guid)
+                    Return CType(Me(Me.tableItemsForBidding.category_idColumn),Integer)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -791,10 +791,10 @@ Partial Public Class ItemsForBiddingDS
             End Set
         End Property
         
-        Public Property recepient_all() As String
+        Public Property recepient_all() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableItemsForBidding.recepient_allColumn),String)
+                    Return CType(Me(Me.tableItemsForBidding.recepient_allColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

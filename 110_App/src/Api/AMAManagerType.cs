@@ -1,0 +1,26 @@
+namespace Api
+{
+    /// <summary>
+    /// Codes of FormatRegistry (missing from the sources; members as FormatRegistry uses them).
+    /// Undefined is the code for a name that matches nothing; ApparatusManager also stands for
+    /// "no special type" in DetectSpecialManagerType.
+    /// </summary>
+    public enum AMAManagerType
+    {
+        Undefined = 0,
+        ApparatusManager,
+        ArbitManager,
+        CreditorManager,
+        ManagerSro,
+        TemporaryManager,
+        ExecutiveManager,
+        FinancialManager,
+        Imprisoned,
+        AROLiquidators,
+        KLManagerInspection,
+        KLManagerOperationalControl,
+        KLManagerAccreditation,
+        AROLiquidatorsSO,
+        AROLiquidatorsSU
+    }
+}
