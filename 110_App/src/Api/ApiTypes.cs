@@ -20,10 +20,11 @@ namespace Api
     }
 
     /// <summary>
-    /// Numbering starts at 1, so default(ConfigValues) is 0 and matches no named member.
+    /// AllStatuses (0, the default) asks for no filter; the filter levels start at 1.
     /// </summary>
     public enum ConfigValues
     {
+        AllStatuses = 0,
         Low = 1,
         Minor = 2,
         High = 3,

@@ -122,7 +122,7 @@ namespace Contacts
             ConfigurableWebClient client = null;
             try
             {
-                client = ((WebClientBase)this).GetClient();
+                client = base.GetClient();
                 client.SetInUse(true);
                 // The cookie is read again for every request, so a login in the browser takes
                 // effect without a restart.
@@ -172,8 +172,8 @@ namespace Contacts
             log.DebugFormat(StringTable.cVw(), text, value);
             string data = Convert.ToBase64String(Encoding.Default.GetBytes(text));
             string valueText = string.Empty;
-            // ConfigValues.b means no value, so the parameter is left empty.
-            if (value != ConfigValues.b)
+            // ConfigValues.AllStatuses means no value, so the parameter is left empty.
+            if (value != ConfigValues.AllStatuses)
             {
                 valueText = ((int)value).ToString();
             }
@@ -204,7 +204,7 @@ namespace Contacts
             log.DebugFormat(StringTable.cVy(), text, value);
             string data = Convert.ToBase64String(Encoding.Default.GetBytes(text));
             string valueText = string.Empty;
-            if (value != ConfigValues.b)
+            if (value != ConfigValues.AllStatuses)
             {
                 valueText = ((int)value).ToString();
             }
