@@ -172,7 +172,7 @@ Partial Public MustInherit Class BaseGenerator
 
         sb.Append("<tr>")
         ' The label cell spans 4 columns for a property-sale procedure and 5 otherwise.
-        sb.Append("<td colspan='" & IIf(DBCommon.CheckProcedureType(Me.ProcedureID, DBCommon.ManagerProcedureType.RealizatsiyaImushchestva), "4", "5") & "'>" & "ИТОГО по всем очередям" & "</td>")
+        sb.Append("<td colspan='" & IIf(DBCommon.CheckProcedureType(Me.ProcedureID, DBCommon.ManagerProcedureType.PropertyRealization), "4", "5") & "'>" & "ИТОГО по всем очередям" & "</td>")
         sb.Append("<td align=""right"">" & String.Format(format, Convert.ToDouble(claimSumInt / dividerNum)) & "</td>")
         sb.Append("<td align=""right"">" & String.Format(format, Convert.ToDouble(confirmedSumInt / dividerNum)) & "</td>")
         Dim totalSub As Decimal
@@ -234,7 +234,7 @@ Partial Public MustInherit Class BaseGenerator
             Dim tmpGroups As IList = tmpAct.GroupBy(Function(i) i.claim_kdl_id).ToList()
             For Each tmpGroup As IList(Of CreditorClaimRow) In tmpGroups
                 AggregateSum(tmpGroup, claimSumInt, confirmedSumInt, creditorClaims, "Вознаграждение временного управляющего",
-                             tmpGroups.Count = counter AndAlso (DBCommon.CheckProcedureType(ProcedureID, DBCommon.ManagerProcedureType.Nablyudenie) OrElse DBCommon.CheckProcedureType(ProcedureID, DBCommon.ManagerProcedureType.Prostaia)))
+                             tmpGroups.Count = counter AndAlso (DBCommon.CheckProcedureType(ProcedureID, DBCommon.ManagerProcedureType.ObservationNew) OrElse DBCommon.CheckProcedureType(ProcedureID, DBCommon.ManagerProcedureType.Observation)))
                 counter += 1
             Next
 

@@ -50,8 +50,8 @@ Public Class ERegistryBuildings
         ' The close date is printed only when it is set and the (parent) procedure is neither
         ' rehabilitation nor external management.
         If Not (Date.Equals(c.CloseDate, Date.MinValue)) AndAlso _
-                ProcId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Rehabilitation) AndAlso _
-                ProcId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement) _
+                ProcId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement) AndAlso _
+                ProcId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) _
                 Then _
                 closedate.Eval(c.CloseDate.ToString("d MMMM yyyy г."))
 

@@ -101,9 +101,9 @@ Public Class ERegistryCurrent
 				              "Вознаграждение временного управляющего",
 				              resultGrouped.Count = countgroups AndAlso
 				              (DBCommon.CheckProcedureType(registryCurrentContext.ProcedureId,
-				                                           DBCommon.ManagerProcedureType.TEMPORARY) _
+				                                           DBCommon.ManagerProcedureType.ObservationNew) _
 				               OrElse DBCommon.CheckProcedureType(registryCurrentContext.ProcedureId,
-				                                                  DBCommon.ManagerProcedureType.FINANCIAL)))
+				                                                  DBCommon.ManagerProcedureType.Observation)))
 				countgroups = countgroups + 1
 			Next
 			'Конкурсные управляющие
@@ -115,9 +115,9 @@ Public Class ERegistryCurrent
 				              "Вознаграждение конкурсного управляющего",
 				              resultGrouped.Count = countgroups AndAlso
 				              (DBCommon.CheckProcedureType(registryCurrentContext.ProcedureId,
-				                                           DBCommon.ManagerProcedureType.COMPETITION) _
+				                                           DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) _
 				               OrElse DBCommon.CheckProcedureType(registryCurrentContext.ProcedureId,
-				                                                  DBCommon.ManagerProcedureType.INTERNAL)))
+				                                                  DBCommon.ManagerProcedureType.CompetitiveProceedings)))
 				countgroups = countgroups + 1
 			Next
 			'Финансовые управляющие
@@ -129,9 +129,9 @@ Public Class ERegistryCurrent
 				              "Вознаграждение финансового управляющего",
 				              resultGrouped.Count = countgroups AndAlso
 				              (DBCommon.CheckProcedureType(registryCurrentContext.ProcedureId,
-				                                           DBCommon.ManagerProcedureType.FINANCIALANTICR) _
+				                                           DBCommon.ManagerProcedureType.DebtRestructuring) _
 				               OrElse DBCommon.CheckProcedureType(registryCurrentContext.ProcedureId,
-				                                                  DBCommon.ManagerProcedureType.PRELIMINARY)))
+				                                                  DBCommon.ManagerProcedureType.PropertyRealization)))
 				countgroups = countgroups + 1
 			Next
 			'Внешние управляющие
@@ -143,9 +143,9 @@ Public Class ERegistryCurrent
 				              "Вознаграждение внешнего управляющего",
 				              resultGrouped.Count = countgroups AndAlso
 				              (DBCommon.CheckProcedureType(registryCurrentContext.ProcedureId,
-				                                           DBCommon.ManagerProcedureType.EXTERNAL) _
+				                                           DBCommon.ManagerProcedureType.ExternalManagementNew) _
 				               OrElse DBCommon.CheckProcedureType(registryCurrentContext.ProcedureId,
-				                                                  DBCommon.ManagerProcedureType.MSO)))
+				                                                  DBCommon.ManagerProcedureType.ExternalManagement)))
 				countgroups = countgroups + 1
 			Next
 		End If

@@ -290,7 +290,7 @@ Public Class HeaderCourtDocument
             builder.Append(GetNewLineF)
         Else
             'Кредитор
-            If DBCommon.CheckProcedureType(_manProcRow.procedure_id, DBCommon.ManagerProcedureType.BankruptcyOfLegalEntity) Then
+            If DBCommon.CheckProcedureType(_manProcRow.procedure_id, DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
                 builder.AppendFormat(GetBoldTextF(String.Format("Заявитель: {0}", ProcedureManagerTitle))).Append(GetNewLineF)
                 ' No line break follows here. The one after the If block ends the last name
                 ' line in both branches.
@@ -309,7 +309,7 @@ Public Class HeaderCourtDocument
 
             ' The debtor block in this branch appears only for legal-entity procedures. Other
             ' procedures show the debtor only through its name in the applicant block.
-            If DBCommon.CheckProcedureType(_manProcRow.procedure_id, DBCommon.ManagerProcedureType.BankruptcyOfLegalEntity) Then
+            If DBCommon.CheckProcedureType(_manProcRow.procedure_id, DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
                 'Должник
                 builder.AppendFormat(GetBoldTextF(String.Format("Должник: {0}", DeptorBO.GetDeptorName(_debtorRow.deptor_id, Nothing, Nothing)))).Append(GetNewLineF)
 

@@ -135,11 +135,11 @@ Public Class ManagerFeeN
         ' An unknown procedure type leaves the Output defaults: RawFee is 0 and Formula is not
         ' set.
         Select Case params._ProcedureId
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.FLBankrupt)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                 CalculateFLBankrupt(params, result)
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.LiquidationOrg)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                 CalculateLiquidationOrg(params, result)
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankrupt)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                 CalculateBankrupt(params, result)
         End Select
         Return result
@@ -164,7 +164,7 @@ Public Class ManagerFeeN
         node.AppendChild(xmlDoc.CreateElement("BaseFee")).AppendChild(xmlDoc.CreateCDataSection(GetFeeSimple([params]).ToString))
         node.AppendChild(xmlDoc.CreateElement("Formula")).AppendChild(xmlDoc.CreateCDataSection(result.Formula))
         node.AppendChild(xmlDoc.CreateElement("Result")).AppendChild(xmlDoc.CreateCDataSection(result.Fee.ToString))
-        If [params]._ProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankrupt) Then
+        If [params]._ProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
             node.AppendChild(xmlDoc.CreateElement("SumForPercent")).AppendChild(xmlDoc.CreateCDataSection(result.SumForPercent.ToString))
 
             ' An unset Date equals Date.MinValue, which is the Output default, so the element
@@ -178,7 +178,7 @@ Public Class ManagerFeeN
             Else
                 node.AppendChild(xmlDoc.CreateElement("procstop"))
             End If
-        ElseIf [params]._ProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.LiquidationOrg) Then
+        ElseIf [params]._ProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) Then
             node.AppendChild(xmlDoc.CreateElement("SumForPercent")).AppendChild(xmlDoc.CreateCDataSection(result.SumForPercent.ToString))
             node.AppendChild(xmlDoc.CreateElement("ClaimPercent")).AppendChild(xmlDoc.CreateCDataSection(result.ClaimPercent.ToString))
 
@@ -186,7 +186,7 @@ Public Class ManagerFeeN
                 node.AppendChild(xmlDoc.CreateElement("DateCalc")).AppendChild(xmlDoc.CreateCDataSection(StringUtil.FormatDateLong(result.DateCalc)))
             End If
 
-        ElseIf [params]._ProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.FLBankrupt) Then
+        ElseIf [params]._ProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
             ' _ManProcedure must be set for this procedure type, because it is read here
             ' without a check. The resolute start date and the continued finish date take
             ' precedence over the ordinary ones when present.
@@ -245,11 +245,11 @@ Public Class ManagerFeeN
 
     Private Function GetFeeSimple([param] As Input) As Double
         Select Case [param]._ProcedureId
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.FLBankrupt)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                 Return feeSimple
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.LiquidationOrg)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                 Return feeSimple
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankrupt)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                 Return feeBankrupt
             Case Else
                 Return 0

@@ -61,9 +61,9 @@ Public Class ManagerInfoTable
   ''' </summary>
   Public Function ProcedureForPhysical() As Boolean
     If Me._procedureRow.custom Then
-      Return Me._procedureRow.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ISKPhysicReorg) OrElse Me._procedureRow.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ISKPhysicLiq)
+      Return Me._procedureRow.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.DebtRestructuring) OrElse Me._procedureRow.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.PropertyRealization)
     Else
-      Return Me._procedureRow.procedure_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ISKPhysicReorg) OrElse Me._procedureRow.procedure_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ISKPhysicLiq)
+      Return Me._procedureRow.procedure_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.DebtRestructuring) OrElse Me._procedureRow.procedure_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.PropertyRealization)
     End If
   End Function
 

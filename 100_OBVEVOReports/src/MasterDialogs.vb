@@ -1354,7 +1354,7 @@ Public Class MasterDialogs
         ' the procedure type of a decision to sell the debtor's enterprise.
         prop = PropsBO.FindPropsRow(_context.paramCache.Props, "feeformula")
         prop.value = ManagerFeeN.Instance.GetManagerFeeFormulaXml(New ManagerFeeN.Input(DemandFromCreditor, _
-                                                                                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.Принятие_решения_о_продаже_предприятия_должника), _
+                                                                                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), _
                                                                                     IncludedDemand))
 
 
@@ -1366,7 +1366,7 @@ Public Class MasterDialogs
 
         ' The plan-development procedure takes its sum from deptorbalanceprice, and every other
         ' procedure takes it from increaseasset. A missing or unparseable value counts as zero.
-        Dim Props As InternalDS.PropsRow = PropsBO.FindPropsRow(_context.paramCache.Props, IIf(row.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Разработка_плана_внешнего_управления__в_том_числе_график_погашения_требований_кредиторов), "deptorbalanceprice", "increaseasset"))
+        Dim Props As InternalDS.PropsRow = PropsBO.FindPropsRow(_context.paramCache.Props, IIf(row.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew), "deptorbalanceprice", "increaseasset"))
         Dim pr As VUProcedureResult
         Dim IncludedDemand As Double = 0
         If Not Props Is Nothing Then
@@ -1379,7 +1379,7 @@ Public Class MasterDialogs
 
         ' pr is set only for the financial manager's report procedure. Otherwise it keeps the
         ' enum's zero value.
-        If (row.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Утверждение_отчета_финансового_управляющего_по_результатам_процедуры_реализации)) Then
+        If (row.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
             Props = PropsBO.FindPropsRow(_context.paramCache.Props, "procedureresult")
             If Not Props Is Nothing Then
                 pr = CType(DataMap.CodeAndDescriptionAttribute.GetValueByDescription(GetType(VUProcedureResult), Props.value), VUProcedureResult)

@@ -87,15 +87,15 @@ Public Class MeasureTable
 		_measureList.AddRange(listMailOut.Select(Function(x) New MeasureTableItem(x, _debtorInfo, listMailIn)))
 		' Procedure types not listed here produce an empty string.
 		Select Case procedureType
-			Case DBCommon.ManagerProcedureType.anfd, DBCommon.ManagerProcedureType.inn, DBCommon.ManagerProcedureType.rspp, DBCommon.ManagerProcedureType.npszk
+			Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtorNew, DBCommon.ManagerProcedureType.AbsentDebtor
 				result = GetMeasuresForProvidingTableANFD()
-			Case DBCommon.ManagerProcedureType.intf, DBCommon.ManagerProcedureType.zz
+			Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
 				result = GetMeasuresForProvidingTableN()
-			Case DBCommon.ManagerProcedureType.ikn, DBCommon.ManagerProcedureType.kuau
+			Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
 				result = GetMeasuresForProvidingTableVU()
-			Case DBCommon.ManagerProcedureType.rd
+			Case DBCommon.ManagerProcedureType.DebtRestructuring
 				result = GetMeasuresForProvidingTableRD()
-			Case DBCommon.ManagerProcedureType.upRP
+			Case DBCommon.ManagerProcedureType.PropertyRealization
 				result = GetMeasuresForProvidingTableRP()
 		End Select
 		Return result

@@ -73,8 +73,8 @@ Public Class OutOfRegistryGenerator
 				' For these procedure types the date appears only once the registry is closed,
 				' i.e. a non-MinValue date. Otherwise the value stays empty. Other types get a
 				' blank date template.
-				Select Case GARTARO.Data.DBCommon.GetProcedureType(ProcedureID, Nothing)
-					Case GARTARO.Data.DBCommon.ManagerProcedureType.ConcCrediProc, GARTARO.Data.DBCommon.ManagerProcedureType.BankrProc, GARTARO.Data.DBCommon.ManagerProcedureType.ConcBankrProc, GARTARO.Data.DBCommon.ManagerProcedureType.PrepConcProc, GARTARO.Data.DBCommon.ManagerProcedureType.PrepConcBankrProc
+				Select Case OBVEVO.Data.DBCommon.GetProcedureType(ProcedureID, Nothing)
+					Case OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings, OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtorNew, OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtor, OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization
 						Dim closeData As DateTime = GARTARO.Data.BO.ManagerProcedureBO.GetRegistryDateClosed(ManagerProcedureCache.ManagerProcedure(0))
 						If Not DateTime.Equals(closeData, DateTime.MinValue) Then
 							value = document.CreateCDataSection((closeData.ToShortDateString + " г.").Replace("]]>", "]] >")).OuterXml

@@ -93,9 +93,9 @@ Public Class RegistryGenerator
                 Dim xmlDoc As New XmlDocument
                 Dim managerProcType As DBCommon.ManagerProcedureType = OBVEVO.Data.DBCommon.GetProcedureType(Me.ProcedureID)
                 Select Case managerProcType
-                    Case DBCommon.ManagerProcedureType.БанкротствоФизическихЛиц, DBCommon.ManagerProcedureType.ФизическоеЛицоБезУДО, _
-                        DBCommon.ManagerProcedureType.ПризнаниеДолжникаБанкротомВЦелях, DBCommon.ManagerProcedureType.ВосстановлениеПлатежеспособности, _
-                        DBCommon.ManagerProcedureType.БанкротствоГраждан, DBCommon.ManagerProcedureType.ФЛБезУДО_БГСОСТ
+                    Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor, _
+                        DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings, _
+                        DBCommon.ManagerProcedureType.AbsentDebtorNew, DBCommon.ManagerProcedureType.AbsentDebtor
                         Dim aa As Date = OBVEVO.Data.BO.ManagerProcedureBO.GetRegistryDateClosed(ManagerProcedureCache.ManagerProcedure(0))
                         ' With no close date, s stays empty and the parameter is still added
                         ' with an empty value. Other procedure types get a blank date

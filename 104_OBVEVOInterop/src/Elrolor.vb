@@ -1729,11 +1729,11 @@ Namespace OBVEVO.Interop
                     Case DBCommon.ManagerProcedureType.DebtRestructuring
                         electronicNumber = Model.ArbitralDecreeType.CompletionReestrResolution
                         decreeType = "о завершении реструктуризации долгов гражданина"
-                    Case DBCommon.ManagerProcedureType.AssetLiquidation, DBCommon.ManagerProcedureType.DeceasedLiquidation
+                    Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor
                         electronicNumber = Model.ArbitralDecreeType.CompletionProperty
                         decreeType = "о завершении реализации имущества гражданина"
-                    Case DBCommon.ManagerProcedureType.BankruptcyProcedure, DBCommon.ManagerProcedureType.BankruptcyProcAbsentDebtor,
-                         DBCommon.ManagerProcedureType.CompBankruptcyProcedure, DBCommon.ManagerProcedureType.CompBankrproc_abs_debtor
+                    Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.AbsentDebtorNew,
+                         DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtor
                         electronicNumber = Model.ArbitralDecreeType.CourtDecisionAbout
                         decreeType = "о завершении конкурсного производства"
                 End Select
@@ -1816,13 +1816,13 @@ Namespace OBVEVO.Interop
                     ' Only observation, bankruptcy, restructuring and asset realisation types get
                     ' a readable name. Any other type leaves procedureType empty.
                     Select Case DBCommon.GetProcedureType(manProcRow.procedure_id, Nothing)
-                        Case DBCommon.ManagerProcedureType.ExecuteProcedure, DBCommon.ManagerProcedureType.Observation
+                        Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                             procedureType = "Наблюдение"
-                        Case DBCommon.ManagerProcedureType.BankruptcyProcedure, DBCommon.ManagerProcedureType.CompBankruptcyProcedure
+                        Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings
                             procedureType = "Конкурсное производство"
                         Case DBCommon.ManagerProcedureType.DebtRestructuring
                             procedureType = "Реструктуризация долгов гражданина"
-                        Case DBCommon.ManagerProcedureType.DeceasedLiquidation, DBCommon.ManagerProcedureType.AssetLiquidation
+                        Case DBCommon.ManagerProcedureType.DeceasedDebtor, DBCommon.ManagerProcedureType.PropertyRealization
                             procedureType = "Реализация имущества гражданина"
                     End Select
 
@@ -1938,7 +1938,7 @@ Namespace OBVEVO.Interop
             ' deceased debtor's estate. An organization gets its name, ОГРН, ИНН and address, with
             ' underscores for a missing ОГРН or ИНН.
             If isPhysical Then
-                foundationStr.Append(GetDebtorDS(debtorRow, isPhysical, procType = DBCommon.ManagerProcedureType.DeceasedLiquidation))
+                foundationStr.Append(GetDebtorDS(debtorRow, isPhysical, procType = DBCommon.ManagerProcedureType.DeceasedDebtor))
             Else
                 foundationStr.Append(debtorRow.name)
                 foundationStr.Append(" (ОГРН ").Append(ManagerProcedureBO.CheckDBNull(debtorRow, "ogrn", "________________"))
@@ -1952,11 +1952,11 @@ Namespace OBVEVO.Interop
             Dim procStartStr As String = String.Empty
 
             Select Case procType
-                Case DBCommon.ManagerProcedureType.ExternalManager, DBCommon.ManagerProcedureType.CompExternalManager
+                Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
                     manProcLiteral = "внешним управляющим"
                     manProcLiteralTo = "внешнему управляющему"
                     procStartStr = "введена процедура внешнего управления. "
-                Case DBCommon.ManagerProcedureType.ExecuteProcedure, DBCommon.ManagerProcedureType.Observation
+                Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                     manProcLiteral = "временным управляющим"
                     manProcLiteralTo = "временному управляющему"
                     procStartStr = "введена процедура наблюдения. "
@@ -1964,18 +1964,18 @@ Namespace OBVEVO.Interop
                     manProcLiteral = "финансовым управляющим"
                     manProcLiteralTo = "финансовому управляющему"
                     procStartStr = "введена процедура реструктуризации долгов. "
-                Case DBCommon.ManagerProcedureType.AssetLiquidation
+                Case DBCommon.ManagerProcedureType.PropertyRealization
                     manProcLiteral = "финансовым управляющим"
                     manProcLiteralTo = "финансовому управляющему"
                     ' sex = True gives "признан" and False gives "признана".
                     procStartStr = String.Format("признан{0} несостоятельным (банкротом) и введена процедура реализации имущества гражданина. ", If(debtorRow.sex, String.Empty, "а"))
-                Case DBCommon.ManagerProcedureType.DeceasedLiquidation
+                Case DBCommon.ManagerProcedureType.DeceasedDebtor
                     manProcLiteral = "финансовым управляющим"
                     manProcLiteralTo = "финансовому управляющему"
                     ' The deceased-debtor text comes from the procedure and is made to end with a
                     ' period so that the paragraph break follows a full sentence.
                     procStartStr = String.Format("{0}", PointAddingIfNeedToEndOfString(ManagerProcedureBO.GetDeceasedFoundation(manProcRow, debtorRow)))
-                Case DBCommon.ManagerProcedureType.CompBankruptcyProcAbsentDebtor, DBCommon.ManagerProcedureType.BankruptcyProcAbsentDebtor
+                Case DBCommon.ManagerProcedureType.AbsentDebtor, DBCommon.ManagerProcedureType.AbsentDebtorNew
                     manProcLiteral = "конкурсным управляющим"
                     manProcLiteralTo = "конкурсному управляющему"
                     procStartStr = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. "
@@ -2069,15 +2069,15 @@ Namespace OBVEVO.Interop
         Public Function GetArbitrManager(procedureType As DBCommon.ManagerProcedureType, isManagerIO As Boolean) As ArbitrManagerType
             Dim result As ArbitrManagerType
             Select Case procedureType
-                Case DBCommon.ManagerProcedureType.ExecuteProcedure, DBCommon.ManagerProcedureType.Observation
+                Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                     ' isManagerIO selects the Sro variant of each manager kind. Procedure types
                     ' not listed here give None for either flag value.
                     result = If(isManagerIO, ArbitrManagerType.AUSro, ArbitrManagerType.AU)
-                Case DBCommon.ManagerProcedureType.ExternalManager, DBCommon.ManagerProcedureType.CompExternalManager
+                Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
                     result = If(isManagerIO, ArbitrManagerType.ArbitrManagerSro, ArbitrManagerType.ArbitrManager)
-                Case DBCommon.ManagerProcedureType.BankruptcyProcAbsentDebtor, DBCommon.ManagerProcedureType.BankruptcyProcedure, DBCommon.ManagerProcedureType.CompBankruptcyProcedure, DBCommon.ManagerProcedureType.CompBankrproc_abs_debtor
+                Case DBCommon.ManagerProcedureType.AbsentDebtorNew, DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtor
                     result = If(isManagerIO, ArbitrManagerType.LiquidationManagerSro, ArbitrManagerType.LiquidationManager)
-                Case DBCommon.ManagerProcedureType.AssetLiquidation, DBCommon.ManagerProcedureType.DebtRestructuring, DBCommon.ManagerProcedureType.DeceasedLiquidation
+                Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DebtRestructuring, DBCommon.ManagerProcedureType.DeceasedDebtor
                     result = If(isManagerIO, ArbitrManagerType.FinManagerSro, ArbitrManagerType.FinManager)
                 Case Else
                     result = ArbitrManagerType.None
@@ -2196,16 +2196,16 @@ Namespace OBVEVO.Interop
                 ' procedure type not listed leaves manProcType empty, and the decree type becomes
                 ' None.
                 Select Case procedureType
-                    Case DBCommon.ManagerProcedureType.ExternalManager, DBCommon.ManagerProcedureType.CompExternalManager
+                    Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
                         manProcType = "о введении внешнего управления"
-                    Case DBCommon.ManagerProcedureType.ExecuteProcedure, DBCommon.ManagerProcedureType.Observation
+                    Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                         manProcType = "о введении наблюдения"
                     Case DBCommon.ManagerProcedureType.DebtRestructuring
                         manProcType = "о признании обоснованным заявления о признании гражданина банкротом и введении реструктуризации его долгов"
-                    Case DBCommon.ManagerProcedureType.AssetLiquidation, DBCommon.ManagerProcedureType.DeceasedLiquidation
+                    Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor
                         manProcType = "о признании гражданина банкротом и введении реализации имущества гражданина"
-                    Case DBCommon.ManagerProcedureType.BankruptcyProcedure, DBCommon.ManagerProcedureType.BankruptcyProcAbsentDebtor,
-                         DBCommon.ManagerProcedureType.CompBankruptcyProcedure, DBCommon.ManagerProcedureType.CompBankrproc_abs_debtor
+                    Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.AbsentDebtorNew,
+                         DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtor
                         manProcType = "о признании должника банкротом и открытии конкурсного производства"
                 End Select
 
@@ -2266,20 +2266,20 @@ Namespace OBVEVO.Interop
                 ' kind used by the message adapter. Unlisted types leave None and an empty text.
                 Dim decreeType As Model.ArbitralDecreeType = Model.ArbitralDecreeType.None
                 Select Case procedureType
-                    Case DBCommon.ManagerProcedureType.ExternalManager, DBCommon.ManagerProcedureType.CompExternalManager
+                    Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
                         manProcType = "о введении внешнего управления"
                         decreeType = Model.ArbitralDecreeType.IntroducingExternalManagement
-                    Case DBCommon.ManagerProcedureType.ExecuteProcedure, DBCommon.ManagerProcedureType.Observation
+                    Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                         manProcType = "о введении наблюдения"
                         decreeType = Model.ArbitralDecreeType.IntroducingObservation
                     Case DBCommon.ManagerProcedureType.DebtRestructuring
                         manProcType = "о признании обоснованным заявления о признании гражданина банкротом и введении реструктуризации его долгов"
                         decreeType = Model.ArbitralDecreeType.DebtRestruct
-                    Case DBCommon.ManagerProcedureType.AssetLiquidation, DBCommon.ManagerProcedureType.DeceasedLiquidation
+                    Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor
                         manProcType = "о признании гражданина банкротом и введении реализации имущества гражданина"
                         decreeType = Model.ArbitralDecreeType.CitizenBankrutcy
-                    Case DBCommon.ManagerProcedureType.BankruptcyProcedure, DBCommon.ManagerProcedureType.BankruptcyProcAbsentDebtor,
-                         DBCommon.ManagerProcedureType.CompBankruptcyProcedure, DBCommon.ManagerProcedureType.CompBankrproc_abs_debtor
+                    Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.AbsentDebtorNew,
+                         DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtor
                         manProcType = "о признании должника банкротом и открытии конкурсного производства"
                         decreeType = Model.ArbitralDecreeType.DeclareBankruptAndOpenBankruptcyProc
                 End Select
@@ -2350,16 +2350,16 @@ Namespace OBVEVO.Interop
                 ' This mapping must stay in line with the ones in PostElrolorMessage2 and with
                 ' GetCourtDecision. Unlisted types give an empty text and CourtDecisionType.None.
                 Select Case procedureType
-                    Case DBCommon.ManagerProcedureType.ExternalManager, DBCommon.ManagerProcedureType.CompExternalManager
+                    Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
                         manProcType = "о введении внешнего управления"
-                    Case DBCommon.ManagerProcedureType.ExecuteProcedure, DBCommon.ManagerProcedureType.Observation
+                    Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                         manProcType = "о введении наблюдения"
                     Case DBCommon.ManagerProcedureType.DebtRestructuring
                         manProcType = "о признании обоснованным заявления о признании гражданина банкротом и введении реструктуризации его долгов"
-                    Case DBCommon.ManagerProcedureType.AssetLiquidation, DBCommon.ManagerProcedureType.DeceasedLiquidation
+                    Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor
                         manProcType = "о признании гражданина банкротом и введении реализации имущества гражданина"
-                    Case DBCommon.ManagerProcedureType.BankruptcyProcedure, DBCommon.ManagerProcedureType.BankruptcyProcAbsentDebtor,
-                         DBCommon.ManagerProcedureType.CompBankruptcyProcedure, DBCommon.ManagerProcedureType.CompBankrproc_abs_debtor
+                    Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.AbsentDebtorNew,
+                         DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtor
                         manProcType = "о признании должника банкротом и открытии конкурсного производства"
                 End Select
 

@@ -218,8 +218,8 @@ namespace OBVEVO.DBUpdate.MailUpdate
             // The request type is stored as text, so "13" and "11" are compared as strings; a
             // value like "013" would fall to the generic branch.
             if (mail.type_request == "13"
-                && (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнвентаризацияИОценкаИмущества))
-                    || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнвентаризацияИОценкаИмущества))))
+                && (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization))
+                    || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization))))
             {
                 includeReport = string.Format("{0} направлен запрос должнику с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу финансовому управляющему всех имеющихся банковских карт, ценных бумаг, товарно-материальных и иных ценностей.",
                                               !mail.Issend_dateNull() ? mail.send_date.ToShortDateString() : String.Empty)
@@ -227,15 +227,15 @@ namespace OBVEVO.DBUpdate.MailUpdate
             }
             else if (!mail.Istype_requestNull() && mail.type_request == "11")
             {
-                if (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.УведомлениеОНаблюдении))
-                    || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.УведомлениеОНаблюдении)))
+                if (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew))
+                    || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)))
                 {
                     includeReport = string.Format("{0} направлено уведомление органам управления должника об ограничениях и обязанностях должника в ходе наблюдения в соответствии со ст. 64 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ, а также запрошены сведения об имеющемся имуществе должника.",
                                                   !mail.Issend_dateNull() ? mail.send_date.ToShortDateString() : String.Empty)
                                                   .Trim();
                 }
-                else if (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтчетОНалоговойНагрузке))
-                         || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтчетОНалоговойНагрузке)))
+                else if (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew))
+                         || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)))
                 {
                     includeReport = string.Format("{0} направлен запрос руководителю должника с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу бухгалтерской и иной документации должника, печатей, штампов, материальных и иных ценностей конкурсному управляющему на основании абз. 2 п. 2 ст. 126 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ.",
                         !mail.Issend_dateNull() ? mail.send_date.ToShortDateString() : String.Empty)
@@ -311,13 +311,13 @@ namespace OBVEVO.DBUpdate.MailUpdate
                     reportString = string.Format("Направлен запрос в {0} о наличии денежных средств на счете", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
                     break;
                 case DBCommon.RequestTypeEnum.УведомлениеОВведении:
-                    if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.УведомлениеОНаблюдении)
-                     || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.УведомлениеОНаблюдении))
+                    if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
+                     || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew))
                     {
                         reportString = "Направлено уведомление органам управления должника об ограничениях и обязанностях должника в ходе наблюдения в соответствии со ст. 64 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ, а также запрошены сведения об имеющемся имуществе должника.";
                     }
-                    else if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтчетОНалоговойНагрузке)
-                          || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтчетОНалоговойНагрузке))
+                    else if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+                          || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew))
                     {
                         reportString = "Направлен запрос руководителю должника с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу бухгалтерской и иной документации должника, печатей, штампов, материальных и иных ценностей конкурсному управляющему на основании абз. 2 п. 2 ст. 126 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ.";
                     }
@@ -327,7 +327,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                     }
                     break;
                 case DBCommon.RequestTypeEnum.УведомлениеОВведенииПроцедурБанкротстваИнвентаризациИПодачиЗаявлениеОПризнаниииДолжникаБанкиртомИВведенииРеструктуризацииДолгов:
-                    if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнвентаризацияИОценкаИмущества) || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнвентаризацияИОценкаИмущества))
+                    if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization))
                     {
                         reportString = "Направлен запрос должнику с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу финансовому управляющему всех имеющихся банковских карт, ценных бумаг, товарно-материальных и иных ценностей.";
                     }

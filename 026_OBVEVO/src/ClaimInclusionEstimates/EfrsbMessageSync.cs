@@ -171,7 +171,7 @@ namespace ClaimInclusionEstimates
             ArbitralDecreeType finishArbitralDecreeType = ArbitralDecreeType.Result;
             // A finish is accepted either as a result decree or, depending on the procedure type,
             // as liquidation for a property complex or as manager removal for every other type.
-            ArbitralDecreeType arbitralDecreeType = type == ManagerProcedureType.PropertyComplex ? ArbitralDecreeType.DebtorWasLiquidated : ArbitralDecreeType.ManagerWasRemoved;
+            ArbitralDecreeType arbitralDecreeType = type == ManagerProcedureType.DebtRestructuring ? ArbitralDecreeType.DebtorWasLiquidated : ArbitralDecreeType.ManagerWasRemoved;
             // Like the start lookup, this takes the first match and does not check for duplicates.
             return efrsbDemandInfos.Where(info => info.EfrsbDemand.ManagerProcedureId == manProcId && (info.ElrolorMessages.EfrsbArbitralDecreeType == finishArbitralDecreeType || info.ElrolorMessages.EfrsbArbitralDecreeType == arbitralDecreeType)).FirstOrDefault();
         }
@@ -267,25 +267,25 @@ namespace ClaimInclusionEstimates
             // any of them for the same production.
             switch (managerProcedureType)
             {
-                case ManagerProcedureType.Conservation:
-                case ManagerProcedureType.SupervisoryBoard:
+                case ManagerProcedureType.ObservationNew:
+                case ManagerProcedureType.Observation:
                     return ArbitralDecreeType.IntroductionOfConservation;
 
-                case ManagerProcedureType.FinancialRecovery:
-                case ManagerProcedureType.Recovery:
-                case ManagerProcedureType.Banrkupt:
-                case ManagerProcedureType.ExternalManagement:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.AbsentDebtor:
                     return ArbitralDecreeType.IntroductionOfRestructuringProceedings;
 
-                case ManagerProcedureType.ForcedLiquidation:
-                case ManagerProcedureType.Bankruptcy:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     return ArbitralDecreeType.IntroductionOfBankruptcyProceedings;
 
-                case ManagerProcedureType.PropertyComplex:
+                case ManagerProcedureType.DebtRestructuring:
                     return ArbitralDecreeType.Introduction;
 
-                case ManagerProcedureType.AnotherInformation:
-                case ManagerProcedureType.PropertyComplexExtension:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     return ArbitralDecreeType.ConsiderationManagerReplacement;
 
                 default:

@@ -180,9 +180,9 @@ namespace MeetingEstimates
 				$"{manProcIdColumn} IN ({string.Join(", ", managerProcIds.Select(GuidSqlString))})";
 
 		private static string GetManagerProcIdInCondition(string manProcIdColumn = "procedure_id") => GetManagerProcIdInCondition(manProcIdColumn,
-						DBCommon.GetGuid(DBCommon.ManagerProcedureType.PersonalBankruptcy),
-						DBCommon.GetGuid(DBCommon.ManagerProcedureType.PersonalBankruptcySimDis),
-						DBCommon.GetGuid(DBCommon.ManagerProcedureType.SecondPersonalBankruptcyWithoutMFC));
+						DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring),
+						DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization),
+						DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor));
 
 		private static string GetReportStatusInCondition(string statusColumn, params ReportStatus[] reportStatuses) =>
 			 $"{statusColumn} IN ({string.Join(", ", reportStatuses.Select(status => EnumSqlString(status)))})";

@@ -260,9 +260,9 @@ namespace MeetingEstimates
         /// Limits the query to the three personal-bankruptcy procedure types.
         /// </summary>
         private static string GetManagerProcIdInCondition() => GetManagerProcIdInCondition("procedure_id",
-                                                              DBCommon.GetGuid(DBCommon.ManagerProcedureType.PersonalBankruptcy),
-                                                              DBCommon.GetGuid(DBCommon.ManagerProcedureType.PersonalBankruptcySimDis),
-                                                              DBCommon.GetGuid(DBCommon.ManagerProcedureType.SecondPersonalBankruptcyWithoutMFC));
+                                                              DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring),
+                                                              DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization),
+                                                              DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor));
         
         private static List<(Guid procedureId, Guid managerId)> GetProcedures(IDbConnection connection, Guid managerId)
 		{

@@ -257,7 +257,7 @@ namespace BankStatementImport
                     // Only the property-realisation procedure for individuals gets a real
                     // appointment ground. Every other type stores -1, which this code uses as "no
                     // ground".
-                    if (courtProcedure.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Реализация_имущества_ФЛ))
+                    if (courtProcedure.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
                     {
                         Common.AddTypedParameter(command, "@appointFoundation", DbType.Int16, (short)courtProcedure.BeginFoundationType);
                     }
@@ -270,7 +270,7 @@ namespace BankStatementImport
                     Common.AddTypedParameter(command, "@manproc_id", DbType.Guid, courtProcedure.ManProcId);
                     // For property realisation the deceased ground and dates mirror the begin
                     // ground, DateResolution and OrderDate. For other types they are -1 and NULL.
-                    if (courtProcedure.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Реализация_имущества_ФЛ))
+                    if (courtProcedure.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
                     {
                         Common.AddTypedParameter(command, "@deceased_foundation", DbType.Int16, (short)courtProcedure.BeginFoundationType);
                         if (string.IsNullOrEmpty(courtProcedure.DateResolution))

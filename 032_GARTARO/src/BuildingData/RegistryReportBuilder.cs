@@ -87,13 +87,13 @@ namespace BuildingData
             var message = String.Empty;
             switch (DBCommon.GetProcedureType(manProcRow.procedure_id))
             {
-                case DBCommon.ManagerProcedureType.Bankrupt:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
                     actionId = Util.ConvertLongToGuid(1146);
                     break;
-                case DBCommon.ManagerProcedureType.Entities:
+                case DBCommon.ManagerProcedureType.ObservationNew:
                     actionId = Util.ConvertLongToGuid(1162);
                     break;
-                case DBCommon.ManagerProcedureType.PrivateBankruptcy:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
                     actionId = Util.ConvertLongToGuid(1011);
                     break;
                 default:
@@ -116,7 +116,7 @@ namespace BuildingData
                 }
             }
 
-            if (DBCommon.GetProcedureType(manProcRow.procedure_id) == DBCommon.ManagerProcedureType.PrivateBankruptcy)
+            if (DBCommon.GetProcedureType(manProcRow.procedure_id) == DBCommon.ManagerProcedureType.DebtRestructuring)
             {
                 // For private bankruptcy with no recorded action, the text falls back to a count
                 // of included creditors with the noun form matched to the number; -1 is possible
@@ -152,8 +152,8 @@ namespace BuildingData
             switch (DBCommon.GetProcedureType(manProcRow.procedure_id))
             {
                 //для этой процедуры правильно брать на дату собрания которое признанно первым
-                case DBCommon.ManagerProcedureType.Bankrupt:
-                case DBCommon.ManagerProcedureType.PrivateBankruptcy:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
                     var assemblyTable = AssemblyBO.GetFirstDoneOrIncompleteAssembly(manProcRow.manproc_id, AssemblyType.Main);
                     if (assemblyTable.Assembly.Count > 0)
                     {
@@ -162,11 +162,11 @@ namespace BuildingData
                     }
                     break;
                 //для этой процедуры правильно брать тек дату
-                case DBCommon.ManagerProcedureType.Entities:
-                case DBCommon.ManagerProcedureType.MarketReview:
-                case DBCommon.ManagerProcedureType.FinancialSupport:
-                case DBCommon.ManagerProcedureType.SubsidiaryBankruptcy:
-                case DBCommon.ManagerProcedureType.FinancialCredit:
+                case DBCommon.ManagerProcedureType.ObservationNew:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.DeceasedDebtor:
                     creditorCount = (int)CreditorRegistryBO.GetIncludedCreditorCountByDate(manProcRow.manproc_id, date);
                     break;
             }
@@ -191,8 +191,8 @@ namespace BuildingData
                 var date = DateTime.Now;
                 switch (DBCommon.GetProcedureType(manProcRow.procedure_id))
                 {
-                    case DBCommon.ManagerProcedureType.FinancialCredit:
-                    case DBCommon.ManagerProcedureType.FinancialSupport:
+                    case DBCommon.ManagerProcedureType.DeceasedDebtor:
+                    case DBCommon.ManagerProcedureType.PropertyRealization:
                         commonSum = CreditorRegistryBO.GetClaimSummByDateForReport(manProcRow.manproc_id, date);
                         break;
 

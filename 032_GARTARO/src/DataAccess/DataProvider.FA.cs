@@ -45,8 +45,8 @@ namespace DataAccess
             OBVEVO.Data.DBCommon.ManagerProcedureType typeProcedure = DBCommon.GetProcedureType(row.procedure_id);
             // Citizen-bankruptcy procedure types look up the action with priority 21; every other
             // type uses 13. The result is that action's completion date, not a text analysis.
-            int priorityAction = (typeProcedure == OBVEVO.Data.DBCommon.ManagerProcedureType.БанкротствоГраждан
-                || typeProcedure == OBVEVO.Data.DBCommon.ManagerProcedureType.БанкротствоГражданВОтношенииКоторыхНачатоСудебноеРазбирательство) ? 21 : 13;
+            int priorityAction = (typeProcedure == OBVEVO.Data.DBCommon.ManagerProcedureType.Observation
+                || typeProcedure == OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew) ? 21 : 13;
 
             // Only the first action with that priority is used. If there is none, or it has no
             // status row or no done date, the result is an empty string.
@@ -73,7 +73,7 @@ namespace DataAccess
         {
             // Legal-entity cases always get an empty book value. The financial-analysis data is
             // only read for other procedure types.
-            if (DBCommon.GetProcedureType(procRow.procedure_id) == OBVEVO.Data.DBCommon.ManagerProcedureType.ДелоЮрЛица)
+            if (DBCommon.GetProcedureType(procRow.procedure_id) == OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)
             {
                 return string.Empty;
             }

@@ -39,13 +39,13 @@ namespace DebtorAccounts
 		/// </summary>
 		public void BuildContextMenu(ContextMenuStrip menuStrip, Guid procedureType)
 		{
-			if (procedureType == DBCommon.GetGuid(ManagerProcedureType.BAAnaliz))
+			if (procedureType == DBCommon.GetGuid(ManagerProcedureType.DebtRestructuring))
 			{
 				menuStrip.Items.Add("Запрос сведений (по известным счетам)", null, AMALetterGetState);
 				menuStrip.Items.Add("Запрос сведений и блокировка/закрытие счетов по должнику и супругам (если неизвестно, есть ли счета)", null, AMALetterAllAccounts);
 				menuStrip.Items.Add("Запрос сведений (если неизвестно, есть ли счета)", null, AMALetterGetUnknownAccounts);
 			}
-			else if (procedureType == DBCommon.GetGuid(ManagerProcedureType.Fin))
+			else if (procedureType == DBCommon.GetGuid(ManagerProcedureType.PropertyRealization))
 			{
 				menuStrip.Items.Add("Запрос сведений по основному счету", null, FinLetterGetState);
 				menuStrip.Items.Add("Запрос сведений и закрытие счетов (по известным счетам)", null, FinLetterCloseAddAccounts);
@@ -54,20 +54,20 @@ namespace DebtorAccounts
 				menuStrip.Items.Add("Запрос сведений и закрытие счетов (если неизвестно, есть ли счета)", null, FinLetterCloseUnknownAccounts);
 				menuStrip.Items.Add("Запрос сведений и блокировка счетов (если неизвестно, есть ли счета)", null, FinLetterBlockUnknownAccounts);
 			}
-			else if (procedureType == DBCommon.GetGuid(ManagerProcedureType.SDP))
+			else if (procedureType == DBCommon.GetGuid(ManagerProcedureType.DeceasedDebtor))
 			{
 				menuStrip.Items.Add("Запрос сведений и закрытие счетов (по известным счетам)", null, SDPLetterCloseAddAccounts);
 				menuStrip.Items.Add("Запрос сведений и блокировка/закрытие счетов по должнику и супругам (если неизвестно, есть ли счета)", null, SDPLetterAllAccounts);
 				menuStrip.Items.Add("Запрос сведений и закрытие счетов (если неизвестно, есть ли счета)", null, SDPLetterCloseUnknownAccounts);
 			}
-			else if (procedureType == DBCommon.GetGuid(ManagerProcedureType.FSOZO) ||
-				procedureType == DBCommon.GetGuid(ManagerProcedureType.FSONV))
+			else if (procedureType == DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedings) ||
+				procedureType == DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedingsNew))
 			{
 				menuStrip.Items.Add("Запрос сведений по основному счету", null, FinLetterGetStateForPreKDProc);
 				menuStrip.Items.Add("Запрос сведений и закрытие счетов (по известным счетам)", null, FinLetterCloseAddAccountsForPreKD);
 				menuStrip.Items.Add("Запрос сведений и закрытие счетов (если неизвестно, есть ли счета)", null, FinLetterCloseUnknownAccountsForPreKD);
 			}
-			else if (procedureType == DBCommon.GetGuid(ManagerProcedureType.KonkBankrot))
+			else if (procedureType == DBCommon.GetGuid(ManagerProcedureType.ObservationNew))
 			{
 				menuStrip.Items.Add("Запрос сведений (по известным счетам)", null, BLetterGetState);
 				menuStrip.Items.Add("Запрос сведений (если неизвестно, есть ли счета)", null, BLetterGetUnknownAccounts);
@@ -75,7 +75,7 @@ namespace DebtorAccounts
 
 			// Every type except SDP gets the closed-accounts request, including types not matched
 			// above.
-			if (procedureType != DBCommon.GetGuid(ManagerProcedureType.SDP))
+			if (procedureType != DBCommon.GetGuid(ManagerProcedureType.DeceasedDebtor))
 			{
 				menuStrip.Items.Add("Запрос сведений по закрытым счетам", null, CLetterAboutClosedAccounts);
 			}
@@ -134,9 +134,9 @@ namespace DebtorAccounts
 
 			//Для фин-го управляюшего это поведение нужно только для основного счета
 			bool onlyMainAccount = olumncommitment_id == AccountOperation.GetState &&
-				(m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.Fin) ||
-					m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.BRep) ||
-					m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.FSOZO));
+				(m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.PropertyRealization) ||
+					m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.AbsentDebtorNew) ||
+					m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedings));
 			// This flag only selects the stricter count rule and the longer warning text.
 			bool onlyAdditionalAccounts = olumncommitment_id == AccountOperation.CloseAddAccounts ||
 											olumncommitment_id == AccountOperation.BlockAccounts;
@@ -201,8 +201,8 @@ namespace DebtorAccounts
 
 					// GetState under KonkBankrot or BAAnaliz records a second, additional section
 					// besides the first-time one.
-					if (m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.KonkBankrot) ||
-						m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.BAAnaliz))
+					if (m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.ObservationNew) ||
+						m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.DebtRestructuring))
 					{
 						Interop.Datamart.DMStatisticSender.Instance.SendStatistic(
 											m_ViewState.Conn,
@@ -222,7 +222,7 @@ namespace DebtorAccounts
 
 				case AccountOperation.CloseUnknownAccounts:
 					// SDP and other types record nothing for this operation.
-					if (m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.FSOZO) || m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.FSONV))
+					if (m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedings) || m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedingsNew))
 					{
 					Interop.Datamart.DMStatisticSender.Instance.SendStatistic(
 						m_ViewState.Conn,
@@ -230,7 +230,7 @@ namespace DebtorAccounts
 						Interop.Datamart.DMStatisticSections.ManagCreationLetterAccountRequestClosingUnkownFinFSO,
 						null);
 					}
-					else if (m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.Fin) )
+					else if (m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.PropertyRealization) )
 					{
 						Interop.Datamart.DMStatisticSender.Instance.SendStatistic(
 							m_ViewState.Conn,
@@ -244,7 +244,7 @@ namespace DebtorAccounts
 				// Only KonkBankrot records this; BAAnaliz sends nothing. Operations without a case
 				// here record nothing at all.
 				case AccountOperation.GetUnknownAccounts:
-					if (m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.KonkBankrot))
+					if (m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.ObservationNew))
 						Interop.Datamart.DMStatisticSender.Instance.SendStatistic(
 							m_ViewState.Conn,
 							m_ViewState.DebtorId,

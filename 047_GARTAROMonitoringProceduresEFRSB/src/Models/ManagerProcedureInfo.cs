@@ -92,7 +92,7 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Models
         /// Criticizing procedures allow 7 days; every other type allows 2.
         /// </summary>
         private static int GetLatePeriod(Guid procedureId)
-            => (procedureId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.CRITICIZING))
+            => (procedureId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring))
                 ? 7
                 : 2;
 

@@ -1060,19 +1060,19 @@ namespace OBVEVO.Model.Assembly
             DBCommon.ManagerProcedureType procType = DBCommon.GetProcedureType(managerProc.procedure_id);
             switch (procType)
             {
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводство:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоОтсутствующий:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторное:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторноеОтсутствующий:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     headerPhrase = "конкурсный управляющий"; break;
-                case DBCommon.ManagerProcedureType.Наблюдение:
-                case DBCommon.ManagerProcedureType.НаблюдениеПовторное:
+                case DBCommon.ManagerProcedureType.ObservationNew:
+                case DBCommon.ManagerProcedureType.Observation:
                     headerPhrase = "временный управляющий"; break;
-                case DBCommon.ManagerProcedureType.ВнешнееУправление:
-                case DBCommon.ManagerProcedureType.ВнешнееУправлениеПовторное:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
                     headerPhrase = "внешний управляющий"; break;
-                case DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина:
-                case DBCommon.ManagerProcedureType.РеструктуризацияДолгов:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
                     headerPhrase = "финансовый управляющий"; break;
             }
             message.Append(BO.ManagerProcedureBO.GetLongFoundation(managerProc.manproc_id, deptor.deptor_id, manager.manager_id, false, true));
@@ -1172,20 +1172,20 @@ namespace OBVEVO.Model.Assembly
             DBCommon.ManagerProcedureType _procedureType = DBCommon.GetProcedureType(id);
             switch (_procedureType)
             {
-                case DBCommon.ManagerProcedureType.Наблюдение:
-                case DBCommon.ManagerProcedureType.НаблюдениеПовторное:
+                case DBCommon.ManagerProcedureType.ObservationNew:
+                case DBCommon.ManagerProcedureType.Observation:
                     return "временный";
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводство:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторное:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
                     return "конкурсный";
-                case DBCommon.ManagerProcedureType.ВнешнееУправление:
-                case DBCommon.ManagerProcedureType.ВнешнееУправлениеПовторное:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
                     return "внешний";
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоОтсутствующий:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторноеОтсутствующий:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     return "конкурсный";
-                case DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина:
-                case DBCommon.ManagerProcedureType.РеструктуризацияДолгов:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
                     return "финансовый";
                 default:
                     return "конкурсный";
@@ -1251,27 +1251,27 @@ namespace OBVEVO.Model.Assembly
             DBCommon.ManagerProcedureType procType = DBCommon.GetProcedureType(managerProc.procedure_id);
             switch (procType)
             {
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводство:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоОтсутствующий:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторное:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторноеОтсутствующий:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     headerPhrase = "конкурсный управляющий"; break;
-                case DBCommon.ManagerProcedureType.Наблюдение:
-                case DBCommon.ManagerProcedureType.НаблюдениеПовторное:
+                case DBCommon.ManagerProcedureType.ObservationNew:
+                case DBCommon.ManagerProcedureType.Observation:
                     headerPhrase = "временный управляющий"; break;
-                case DBCommon.ManagerProcedureType.ВнешнееУправление:
-                case DBCommon.ManagerProcedureType.ВнешнееУправлениеПовторное:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
                     headerPhrase = "внешний управляющий"; break;
-                case DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина:
-                case DBCommon.ManagerProcedureType.РеструктуризацияДолгов:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
                     headerPhrase = "финансовый управляющий"; break;
             }
             string adressee = string.Empty;
             // For citizen procedures the addressee is the debtor's full name in the genitive case,
             // or a blank line when the name parts are empty. Other types use the stored name
             // unchanged.
-            if (procType == DBCommon.ManagerProcedureType.РеструктуризацияДолгов ||
-                procType == DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина)
+            if (procType == DBCommon.ManagerProcedureType.DebtRestructuring ||
+                procType == DBCommon.ManagerProcedureType.PropertyRealization)
             {
                 string initials = StringUtils.FullName(BO.ManagerProcedureBO.CheckDBNull(deptor, "first_name", string.Empty),
                 BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty));
@@ -1305,19 +1305,19 @@ namespace OBVEVO.Model.Assembly
             DBCommon.ManagerProcedureType procType = DBCommon.GetProcedureType(managerProc.procedure_id);
             switch (procType)
             {
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводство:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоОтсутствующий:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторное:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторноеОтсутствующий:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     headerPhrase = "конкурсный управляющий"; break;
-                case DBCommon.ManagerProcedureType.Наблюдение:
-                case DBCommon.ManagerProcedureType.НаблюдениеПовторное:
+                case DBCommon.ManagerProcedureType.ObservationNew:
+                case DBCommon.ManagerProcedureType.Observation:
                     headerPhrase = "временный управляющий"; break;
-                case DBCommon.ManagerProcedureType.ВнешнееУправление:
-                case DBCommon.ManagerProcedureType.ВнешнееУправлениеПовторное:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
                     headerPhrase = "внешний управляющий"; break;
-                case DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина:
-                case DBCommon.ManagerProcedureType.РеструктуризацияДолгов:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
                     headerPhrase = "финансовый управляющий"; break;
             }
             message.Append(BO.ManagerProcedureBO.GetLongFoundation(managerProc.manproc_id, deptor.deptor_id, manager.manager_id, false, true));
@@ -1379,15 +1379,15 @@ namespace OBVEVO.Model.Assembly
             GetManagerFoundation(managerProc, fioBuilder);
             switch (DBCommon.GetProcedureType(managerProc.procedure_id))
             {
-                case DBCommon.ManagerProcedureType.РеструктуризацияДолгов:
-                case DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
                     // For property sale the name is nominative; for debt restructuring it is
                     // genitive.
-                    if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина)
+                    if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.PropertyRealization)
                     {
                         _d_name = _m_name;
                     }
-                    if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.РеструктуризацияДолгов)
+                    if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.DebtRestructuring)
                     {
                         _d_name = _all_m_name;
                     }
@@ -1422,8 +1422,8 @@ namespace OBVEVO.Model.Assembly
                     break;
             }
 
-            if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.ВнешнееУправление ||
-                DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.ВнешнееУправлениеПовторное)
+            if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.ExternalManagementNew ||
+                DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.ExternalManagement)
             {
                 _appointment = "введена процедура внешнего управления. ";
                 fioBuilder.AppendFormat("{0}нешним управляющим утвержден{1} ", fioBuilder.Length > 0 ? "в" : "В",
@@ -1432,8 +1432,8 @@ namespace OBVEVO.Model.Assembly
                 _action = "внешний управляющий";
                 managerPost = " в отношении ";
             }
-            else if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.Наблюдение ||
-                DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.НаблюдениеПовторное)
+            else if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.ObservationNew ||
+                DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.Observation)
             {
                 _appointment = "введена процедура наблюдения. ";
                 fioBuilder.AppendFormat("{0}ременным управляющим утвержден{1} ", fioBuilder.Length > 0 ? "в" : "В",
@@ -1442,7 +1442,7 @@ namespace OBVEVO.Model.Assembly
                 _action = "временный управляющий";
                 managerPost = " в отношении ";
             }
-            else if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.РеструктуризацияДолгов)
+            else if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.DebtRestructuring)
             {
                 _appointment = "введена процедура реструктуризации долгов. ";
                 fioBuilder.AppendFormat("{0}инансовым управляющим утвержден{1} ", fioBuilder.Length > 0 ? "ф" : "Ф",
@@ -1451,7 +1451,7 @@ namespace OBVEVO.Model.Assembly
                 _action = "финансовый управляющий";
                 managerPost = " в отношении ";
             }
-            else if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина)
+            else if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.PropertyRealization)
             {
                 // The verdict is put into the feminine form when deptor.sex is false and the
                 // masculine form otherwise.
@@ -1464,9 +1464,9 @@ namespace OBVEVO.Model.Assembly
                 _action = "финансовый управляющий";
             }
             else if (DBCommon.GetProcedureType(managerProc.procedure_id) ==
-                DBCommon.ManagerProcedureType.КонкурсноеПроизводствоОтсутствующий ||
+                DBCommon.ManagerProcedureType.AbsentDebtorNew ||
                 DBCommon.GetProcedureType(managerProc.procedure_id) ==
-                DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторноеОтсутствующий)
+                DBCommon.ManagerProcedureType.AbsentDebtor)
             {
                 _appointment = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. ";
                 fioBuilder.AppendFormat("{0}онкурсным управляющим утвержден{1} ", fioBuilder.Length > 0 ? "к" : "К",
@@ -1490,8 +1490,8 @@ namespace OBVEVO.Model.Assembly
             // "the meeting … was held invalid". The double space in the first phrase is part of
             // the output.
             barmessage += Done ? "собранием работников, бывших работников  " : "собрание работников, бывших работников ";
-            if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина ||
-                DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.РеструктуризацияДолгов)
+            if (DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.PropertyRealization ||
+                DBCommon.GetProcedureType(managerProc.procedure_id) == DBCommon.ManagerProcedureType.DebtRestructuring)
             {
                 _d_name = _all_m_name;
             }
@@ -1552,13 +1552,13 @@ namespace OBVEVO.Model.Assembly
             // leaves it empty.
             switch (procType)
             {
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводство:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоОтсутствующий:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторное:
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводствоПовторноеОтсутствующий:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     headerPhrase = "конкурсный управляющий"; break;
-                case DBCommon.ManagerProcedureType.ВнешнееУправление:
-                case DBCommon.ManagerProcedureType.ВнешнееУправлениеПовторное:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
                     headerPhrase = "внешний управляющий"; break;
             }
             message.Append(BO.ManagerProcedureBO.GetLongFoundation(managerProc.manproc_id, deptor.deptor_id, manager.manager_id, false, true));
@@ -1627,8 +1627,8 @@ namespace OBVEVO.Model.Assembly
             // Builder meetings always describe the debtor as an organisation with OGRN, INN and
             // address.
             _all_d_name = _d_name + " (ОГРН " + _d_ogrn + ", ИНН " + _d_inn + ", адрес: " + _d_adress + ") ";
-            if (procType == DBCommon.ManagerProcedureType.ВнешнееУправление ||
-                procType == DBCommon.ManagerProcedureType.ВнешнееУправлениеПовторное)
+            if (procType == DBCommon.ManagerProcedureType.ExternalManagementNew ||
+                procType == DBCommon.ManagerProcedureType.ExternalManagement)
             {
                 _appointment = "введена процедура внешнего управления. ";
                 fioBuilder.AppendFormat("{0}нешним управляющим утвержден{1} ", fioBuilder.Length > 0 ? "в" : "В",
@@ -1637,7 +1637,7 @@ namespace OBVEVO.Model.Assembly
                 _action = "внешний управляющий";
                 managerPost = " в отношении ";
             }
-            else if (procType == DBCommon.ManagerProcedureType.КонкурсноеПроизводствоОтсутствующий)
+            else if (procType == DBCommon.ManagerProcedureType.AbsentDebtorNew)
             {
                 _appointment = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. ";
                 fioBuilder.AppendFormat("{0}онкурсным управляющим утвержден{1} ", fioBuilder.Length > 0 ? "к" : "К",
@@ -1795,13 +1795,13 @@ namespace OBVEVO.Model.Assembly
             var procedureType = DBCommon.GetProcedureType(managerProc.procedure_id);
             switch (procedureType)
             {
-                case DBCommon.ManagerProcedureType.РеструктуризацияДолгов:
-                case DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина:
-                    if (procedureType == DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина)
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                    if (procedureType == DBCommon.ManagerProcedureType.PropertyRealization)
                     {
                         _d_name = _m_name;
                     }
-                    if (procedureType == DBCommon.ManagerProcedureType.РеструктуризацияДолгов)
+                    if (procedureType == DBCommon.ManagerProcedureType.DebtRestructuring)
                     {
                         _d_name = _all_m_name;
                     }
@@ -1834,8 +1834,8 @@ namespace OBVEVO.Model.Assembly
                     break;
             }
 
-            if (procedureType == DBCommon.ManagerProcedureType.ВнешнееУправление ||
-                procedureType == DBCommon.ManagerProcedureType.ВнешнееУправлениеПовторное)
+            if (procedureType == DBCommon.ManagerProcedureType.ExternalManagementNew ||
+                procedureType == DBCommon.ManagerProcedureType.ExternalManagement)
             {
                 _appointment = "введена процедура внешнего управления. ";
                 fioBuilder.AppendFormat("{0}нешним управляющим утвержден{1} ", fioBuilder.Length > 0 ? "в" : "В",
@@ -1844,8 +1844,8 @@ namespace OBVEVO.Model.Assembly
                 _action = "внешний управляющий";
                 managerPost = " в отношении ";
             }
-            else if (procedureType == DBCommon.ManagerProcedureType.Наблюдение ||
-                procedureType == DBCommon.ManagerProcedureType.НаблюдениеПовторное)
+            else if (procedureType == DBCommon.ManagerProcedureType.ObservationNew ||
+                procedureType == DBCommon.ManagerProcedureType.Observation)
             {
                 _appointment = "введена процедура наблюдения. ";
                 fioBuilder.AppendFormat("{0}ременным управляющим утвержден{1} ", fioBuilder.Length > 0 ? "в" : "В",
@@ -1854,7 +1854,7 @@ namespace OBVEVO.Model.Assembly
                 _action = "временный управляющий";
                 managerPost = " в отношении ";
             }
-            else if (procedureType == DBCommon.ManagerProcedureType.РеструктуризацияДолгов)
+            else if (procedureType == DBCommon.ManagerProcedureType.DebtRestructuring)
             {
                 _appointment = "введена процедура реструктуризации долгов. ";
                 fioBuilder.AppendFormat("{0}инансовым управляющим утвержден{1} ", fioBuilder.Length > 0 ? "ф" : "Ф",
@@ -1863,7 +1863,7 @@ namespace OBVEVO.Model.Assembly
                 _action = "финансовый управляющий";
                 managerPost = " в отношении ";
             }
-            else if (procedureType == DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина)
+            else if (procedureType == DBCommon.ManagerProcedureType.PropertyRealization)
             {
                 _appointment = !deptor.sex ? "признана несостоятельной (банкротом) и введена процедура реализации имущества гражданина. " : "признан несостоятельным (банкротом) и введена процедура реализации имущества гражданина. ";
                 fioBuilder.AppendFormat("{0}инансовым управляющим утвержден{1} ", fioBuilder.Length > 0 ? "ф" : "Ф",
@@ -1871,7 +1871,7 @@ namespace OBVEVO.Model.Assembly
                 _manager_adr = "финансовому управляющему";
                 _action = "финансовый управляющий";
             }
-            else if (procedureType == DBCommon.ManagerProcedureType.КонкурсноеПроизводствоОтсутствующий)
+            else if (procedureType == DBCommon.ManagerProcedureType.AbsentDebtorNew)
             {
                 _appointment = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. ";
                 fioBuilder.AppendFormat("{0}онкурсным управляющим утвержден{1} ", fioBuilder.Length > 0 ? "к" : "К",

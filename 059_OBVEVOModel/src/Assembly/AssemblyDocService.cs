@@ -795,13 +795,13 @@ namespace OBVEVO.Model.Assembly
                         text = "Внешний управляющий ознакомил присутствующих с отчетом внешнего управляющего " + debtorName + " и приложенными к нему материалами. ";
                     }
                     else if (agendaRow.названиеВопроса.StartsWith("Отчет финансового управляющего")
-                        && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Restructuring)))
+                        && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)))
                     {
                         text = "Финансовый управляющий ознакомил присутствующих с отчетом о своей деятельности и о ходе проведения процедуры реструктуризации долгов в отношении "
                             + ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Родительный, !debRow.sex) + " и приложенными к нему материалами. ";
                     }
                     else if (agendaRow.названиеВопроса.StartsWith("Отчет финансового управляющего")
-                        && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.SalePropriety)))
+                        && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)))
                     {
                         text = "Финансовый управляющий ознакомил присутствующих с отчетом о своей деятельности и о ходе проведения процедуры реализации имущества в отношении "
                             + ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Родительный, !debRow.sex) + " и приложенными к нему материалами. ";

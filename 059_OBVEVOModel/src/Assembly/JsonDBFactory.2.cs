@@ -261,12 +261,12 @@ namespace OBVEVO.Model.Assembly
             }));
 
 
-            var zalnenexSalesManId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ZalnenexSaleMan);
-            var grandBidId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.GrandBid);
-            var vfosSpecialId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VfosSpecial);
-            var micexId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Micex);
-            var vfosRegionId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VfosRegion);
-            var vfosFederalId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VfosFederal);
+            var zalnenexSalesManId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew);
+            var grandBidId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew);
+            var vfosSpecialId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew);
+            var micexId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew);
+            var vfosRegionId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization);
+            var vfosFederalId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring);
             // All three special meeting types get the ballot package. Only a reconciliation
             // meeting also gets a report, and only for the three procedure ids listed. The other
             // types fall to the else branch and add the creditor registry, document 37, with an

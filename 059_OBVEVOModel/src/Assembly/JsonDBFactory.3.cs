@@ -307,7 +307,7 @@ namespace OBVEVO.Model.Assembly
             // settlement type.
             if (parentProcId == Guid.Empty)
                 parentProcId = manProcId;
-            var parentProcIsPretrialSettlement = parentProcId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.PretrialSettlement);
+            var parentProcIsPretrialSettlement = parentProcId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring);
 
             foreach (ContactRow row in contacts.Rows)
             {
@@ -367,7 +367,7 @@ namespace OBVEVO.Model.Assembly
             var parentProcId = ManagerProcedureBO.DefineParentId(manProcId);
             if (parentProcId == Guid.Empty)
                 parentProcId = manProcId;
-            var parentProcIsPretrialSettlement = parentProcId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.PretrialSettlement);
+            var parentProcIsPretrialSettlement = parentProcId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring);
 
             foreach (var claimInfo in factInfo)
             {

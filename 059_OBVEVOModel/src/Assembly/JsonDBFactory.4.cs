@@ -36,7 +36,7 @@ namespace OBVEVO.Model.Assembly
             {
                 manProcTypeParentId = manProcType;
             }
-            var isMeetingStartController = manProcTypeParentId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВызовРешен);
+            var isMeetingStartController = manProcTypeParentId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring);
             foreach (IGrouping<Guid, CreditorRegistryDS.CreditorClaimRow> notAllVoteIdInClaim in notAllVoteIds)
             {
                 var contact_idsInAllVote = notAllVoteIdInClaim.Select(x => x.contact_id);
@@ -79,7 +79,7 @@ namespace OBVEVO.Model.Assembly
             {
                 manProcTypeParentId = manProcType;
             }
-            var isMeetingStart = manProcTypeParentId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВызовРешен);
+            var isMeetingStart = manProcTypeParentId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring);
             foreach (ContactDS.ContactRow row in contacts.Rows)
             {
                 // notifyMembers may already hold contacts from earlier passes. The first status

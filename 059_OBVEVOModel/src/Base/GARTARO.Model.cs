@@ -284,7 +284,7 @@ namespace OBVEVO.Model.Auction
             var mp = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure[0];
             // Personal property only applies when the procedure is a bankruptcy of a natural
             // person or of a sole trader.
-            if (DBCommon.CheckProcedureType(mp.procedure_id, DBCommon.ManagerProcedureType.Bankruptcy_Person) || DBCommon.CheckProcedureType(mp.procedure_id, DBCommon.ManagerProcedureType.Bankruptcy_IP)) {
+            if (DBCommon.CheckProcedureType(mp.procedure_id, DBCommon.ManagerProcedureType.DebtRestructuring) || DBCommon.CheckProcedureType(mp.procedure_id, DBCommon.ManagerProcedureType.PropertyRealization)) {
                 var lstPersonalProperty = ItemListBO.GetItemListForIG(manProcId);
                 foreach (var personalItem in  lstPersonalProperty.ItemList) {
                     Dictionary<string, object> json = (Dictionary<string, object>)_jssObject.DeserializeObject(personalItem.json);

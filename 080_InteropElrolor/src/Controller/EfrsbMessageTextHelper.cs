@@ -133,23 +133,23 @@ namespace Interop.Elrolor.Controller
 			// so the date, time and address appended below read on from it.
 			switch (procedureType)
 			{
-				case ManagerProcedureType.PreConcoursemenSupervision:
 				case ManagerProcedureType.Observation:
-				case ManagerProcedureType.FirstMeetingCreditors:
+				case ManagerProcedureType.ObservationNew:
+				case ManagerProcedureType.DebtRestructuring:
 					sb.Append("Судебное заседание по рассмотрению дела о банкротстве назначено на");
 					break;
-				case ManagerProcedureType.FinancialRehabilitation:
-				case ManagerProcedureType.FinanceManagement:
+				case ManagerProcedureType.PropertyRealization:
+				case ManagerProcedureType.DeceasedDebtor:
 					sb.Append("Судебное заседание по рассмотрению отчета финансового управляющего по результатам процедуры реализации имущества гражданина назначено на");
 					break;
-				case ManagerProcedureType.ExternalManagement:
-				case ManagerProcedureType.Bankruptcy:
-				case ManagerProcedureType.AccaptanceDocumentsAsRecognizedBankruptcyCase:
-				case ManagerProcedureType.RestructuringDebts:
+				case ManagerProcedureType.CompetitiveProceedings:
+				case ManagerProcedureType.CompetitiveProceedingsNew:
+				case ManagerProcedureType.AbsentDebtor:
+				case ManagerProcedureType.AbsentDebtorNew:
 					sb.Append("Судебное заседание по рассмотрению отчета конкурсного управляющего о результатах проведения конкурсного производства назначено на");
 					break;
-				case ManagerProcedureType.TransferOfManagement:
-				case ManagerProcedureType.AdministrativeManager:
+				case ManagerProcedureType.ExternalManagement:
+				case ManagerProcedureType.ExternalManagementNew:
 					sb.Append("Судебное заседание по результатам процедуры внешнего управления назначено на");
 					break;
 				// Unlisted procedure types fall back to the general bankruptcy-case wording.

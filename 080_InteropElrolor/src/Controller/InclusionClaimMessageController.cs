@@ -332,28 +332,28 @@ namespace Interop.Elrolor.Controller
 
             switch (procedureType)
             {
-                case ManagerProcedureType.Indefinite:
-                case ManagerProcedureType.Parent:
+                case ManagerProcedureType.ObservationNew:
+                case ManagerProcedureType.Observation:
                     // As acting manager the adjective takes the genitive form, to agree with
                     // "исполняющий обязанности". Procedure types not listed here get no adjective.
                     sb.Append(manProcRow.is_iomanager ? "временного" : "временный");
                     break;
 
-                case ManagerProcedureType.Competetive:
-                case ManagerProcedureType.Reformation:
-                case ManagerProcedureType.Liquidation:
-                case ManagerProcedureType.Mortgage:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.AbsentDebtor:
                     sb.Append(manProcRow.is_iomanager ? "конкурсного" : "конкурсный");
                     break;
 
-                case ManagerProcedureType.External:
-                case ManagerProcedureType.ExternalFu:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     sb.Append(manProcRow.is_iomanager ? "внешнего" : "внешний");
                     break;
 
-                case ManagerProcedureType.ExternalFi:
-                case ManagerProcedureType.ExternalMfu:
-                case ManagerProcedureType.ExternalMfi:
+                case ManagerProcedureType.DebtRestructuring:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     sb.Append(manProcRow.is_iomanager ? "финансового" : "финансовый");
                     break;
             }

@@ -208,34 +208,34 @@ namespace Interop.Elrolor.Controller
 
             switch (procedureType)
             {
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводства:
-                case DBCommon.ManagerProcedureType.ПроцедураБанкротстваЮридическогоЛицаРеализующегоФинансовуюУслугу:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
                     procedureText = "открыто конкурсное производство";
                     // Only the bankruptcy-proceedings types fill recognitionText. For the other
                     // company types it stays empty, so the closing sentence carries just the
                     // procedure text.
                     recognitionText = "признано несостоятельным (банкротом), ";
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводстваПоУпрощеннойПроцедуреОтсутствующегоДолжника:
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводстваПоУпрощеннойПроцедуреОтсутствующегоДолжникаРеализующегоФинансовуюУслугу:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     procedureText = "открыто конкурсное производство";
                     recognitionText = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, ";
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураНаблюдения:
-                case DBCommon.ManagerProcedureType.ПроцедураНаблюденияБанкротстваЮридическогоЛицаРеализующегоФинансовуюУслугу:
+                case DBCommon.ManagerProcedureType.ObservationNew:
+                case DBCommon.ManagerProcedureType.Observation:
                     procedureText = "введена процедура наблюдения";
                     separator = " в отношении ";
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураВнешнегоУправления:
-                case DBCommon.ManagerProcedureType.ПроцедураВнешнегоУправленияБанкротстваЮридическогоЛицаРеализующегоФинансовуюУслугу:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
                     procedureText = "введена процедура внешнего управления";
                     separator = " в отношении ";
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураРеструктуризацииДолгов:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
                     procedureText = "введена процедура реструктуризации долгов";
                     separator = " в отношении ";
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаГражданина:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
                     // In this row the sex flag is true for a male debtor, which selects the
                     // masculine form of "признан".
                     if (debtorRow.sex)
@@ -247,7 +247,7 @@ namespace Interop.Elrolor.Controller
                         procedureText = "признана несостоятельной (банкротом) и введена процедура реализации имущества гражданина";
                     }
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина:
+                case DBCommon.ManagerProcedureType.DeceasedDebtor:
                 // The deceased-citizen type and any type not listed here both take their wording
                 // from GetDeceasedFoundation.
                 default:
@@ -279,9 +279,9 @@ namespace Interop.Elrolor.Controller
 
             // These three procedure types are the ones applied to citizens. They get a personal
             // block with birth details, SNILS and residence instead of OGRN and a legal address.
-            if (procedureType == DBCommon.ManagerProcedureType.ПроцедураРеструктуризацииДолгов ||
-                procedureType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаГражданина ||
-                procedureType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина)
+            if (procedureType == DBCommon.ManagerProcedureType.DebtRestructuring ||
+                procedureType == DBCommon.ManagerProcedureType.PropertyRealization ||
+                procedureType == DBCommon.ManagerProcedureType.DeceasedDebtor)
             {
                 string fullName = StringUtils.FullName(debtorRow.Isfirst_nameNull() ? string.Empty : debtorRow.first_name,
                                                        debtorRow.Ismiddle_nameNull() ? string.Empty : debtorRow.middle_name,
@@ -290,13 +290,13 @@ namespace Interop.Elrolor.Controller
                 // Realization uses the undeclined full name, while restructuring needs the
                 // accusative form because of "в отношении".
                 string debtorName = string.Empty;
-                if (procedureType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаГражданина ||
-                    procedureType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина)
+                if (procedureType == DBCommon.ManagerProcedureType.PropertyRealization ||
+                    procedureType == DBCommon.ManagerProcedureType.DeceasedDebtor)
                 {
                     debtorName = fullName == string.Empty ? HRULE12 : fullName;
                 }
 
-                if (procedureType == DBCommon.ManagerProcedureType.ПроцедураРеструктуризацииДолгов)
+                if (procedureType == DBCommon.ManagerProcedureType.DebtRestructuring)
                 {
                     if (string.IsNullOrEmpty(fullName))
                     {
@@ -322,7 +322,7 @@ namespace Interop.Elrolor.Controller
                 messageBuilder.AppendFormat(" (дата рождения: {0} г.", debtorRow.Isdate_birthNull() ? HRULE12 : debtorRow.date_birth.ToShortDateString());
                 messageBuilder.AppendFormat(", место рождения: {0}", debtorRow.Isplace_birthNull() ? HRULE12 : debtorRow.place_birth);
 
-                if (procedureType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина)
+                if (procedureType == DBCommon.ManagerProcedureType.DeceasedDebtor)
                 {
                     messageBuilder.AppendFormat(", дата смерти: {0} г.", debtorRow.Isdate_deathNull() ? HRULE12 : debtorRow.date_death.ToShortDateString());
                 }
@@ -356,7 +356,7 @@ namespace Interop.Elrolor.Controller
 
                 // A deregistered deceased debtor gets a fixed phrase that replaces whichever
                 // address text was chosen above.
-                if (procedureType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина && debtorRow.deregistred)
+                if (procedureType == DBCommon.ManagerProcedureType.DeceasedDebtor && debtorRow.deregistred)
                 {
                     addressText = ", адрес регистрации по месту жительства: снят с регистрации в связи со смертью";
                 }
@@ -748,8 +748,8 @@ namespace Interop.Elrolor.Controller
 
             switch (procedureType)
             {
-                case DBCommon.ManagerProcedureType.ПроцедураНаблюдения:
-                case DBCommon.ManagerProcedureType.ПроцедураНаблюденияБанкротстваЮридическогоЛицаРеализующегоФинансовуюУслугу:
+                case DBCommon.ManagerProcedureType.ObservationNew:
+                case DBCommon.ManagerProcedureType.Observation:
                     stringBuilder.AppendLine();
                     // Observation uses the company name undeclined. The restructuring and
                     // realization branches decline the citizen's name.
@@ -757,10 +757,10 @@ namespace Interop.Elrolor.Controller
                         debtorRow.name + " наблюдения в газете «Коммерсантъ». " + addressText).AppendLine();
                     stringBuilder.AppendFormat("Судебное заседание по рассмотрению дела о банкротстве назначено на {0}.", courtHearingText);
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводства:
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводстваПоУпрощеннойПроцедуреОтсутствующегоДолжника:
-                case DBCommon.ManagerProcedureType.ПроцедураБанкротстваЮридическогоЛицаРеализующегоФинансовуюУслугу:
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводстваПоУпрощеннойПроцедуреОтсутствующегоДолжникаРеализующегоФинансовуюУслугу:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     stringBuilder.AppendLine();
                     stringBuilder.Append("Реестр требований кредиторов подлежит закрытию " + registryCloseDate +
                         " (по истечении двух месяцев с даты опубликования сообщения об открытии конкурсного производства в отношении " +
@@ -773,14 +773,14 @@ namespace Interop.Elrolor.Controller
                         DeclensionExtensions.AppendCourtHearingText(stringBuilder, manProcRow, contactDs.Contact[0]);
                     }
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураВнешнегоУправления:
-                case DBCommon.ManagerProcedureType.ПроцедураВнешнегоУправленияБанкротстваЮридическогоЛицаРеализующегоФинансовуюУслугу:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
                     if (efrsbMessageSettingsInfo.ShowDateNextCourtHearing)
                     {
                         DeclensionExtensions.AppendCourtHearingText(stringBuilder, manProcRow, contactDs.Contact[0]);
                     }
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураРеструктуризацииДолгов:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
                     DeclensionFIOInfo restructuringDebtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow);
                     stringBuilder.AppendLine();
                     stringBuilder.Append("Для целей включения в реестр требований кредиторов и участия в первом собрании кредиторов требования принимаются в течение двух месяцев с даты опубликования сообщения о введении в отношении " +
@@ -788,8 +788,8 @@ namespace Interop.Elrolor.Controller
                         " реструктуризации долгов в газете «Коммерсантъ». " + addressText).AppendLine();
                     stringBuilder.AppendFormat("Судебное заседание по рассмотрению дела о банкротстве назначено на {0}.", courtHearingText);
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаГражданина:
-                case DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                case DBCommon.ManagerProcedureType.DeceasedDebtor:
                     DeclensionFIOInfo realizationDebtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow);
                     stringBuilder.AppendLine();
                     stringBuilder.Append("Реестр требований кредиторов подлежит закрытию " + registryCloseDate +
@@ -1083,8 +1083,8 @@ namespace Interop.Elrolor.Controller
             DBCommon.ManagerProcedureType procedureId = DBCommon.GetProcedureType(manProcRow.procedure_id);
             List<DBCommon.ManagerProcedureType> exeptionProcedures = new List<DBCommon.ManagerProcedureType>
             {
-                DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаГражданина,
-                DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина
+                DBCommon.ManagerProcedureType.PropertyRealization,
+                DBCommon.ManagerProcedureType.DeceasedDebtor
             };
 
             if (exeptionProcedures.Contains(procedureId) &&
@@ -1194,8 +1194,8 @@ namespace Interop.Elrolor.Controller
             string releaseIndefinalsMessage = string.Format("{0} освобождается от дальнейшего исполнения требований кредиторов, в том числе требований кредиторов, не заявленных при введении реализации имущества гражданина.", debtorNameNP);
             if (procedureFinish != null)
             {
-                if (procedureType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаГражданина ||
-                    procedureType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина)
+                if (procedureType == DBCommon.ManagerProcedureType.PropertyRealization ||
+                    procedureType == DBCommon.ManagerProcedureType.DeceasedDebtor)
                 {
                     var sbfinalsMessageSB = new StringBuilder();
                     if (procedureFinish.ReleaseType == ReleaseType.ReleaseForDebtor)
@@ -1225,13 +1225,13 @@ namespace Interop.Elrolor.Controller
 
             switch (procedureType)
             {
-                case DBCommon.ManagerProcedureType.ПроцедураРеструктуризацииДолгов:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
                     stringBuilder.AppendFormat("Настоящим сообщаю, что {0} {1} от {2} по делу № {3} ",
                         determinationType, determinationLastName, date, manProcRow.verdict_id);
                     stringBuilder.AppendFormat("завершена процедура реструктуризации долгов {0}.", debtorName);
                     break;
 
-                case DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаГражданина:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
                     stringBuilder.AppendFormat("Настоящим сообщаю, что {0} {1} от {2} по делу № {3} ",
                         determinationType, determinationLastName, date, manProcRow.verdict_id);
                     stringBuilder.AppendFormat("завершена процедура реализации имущества {0}.", debtorName);
@@ -1239,7 +1239,7 @@ namespace Interop.Elrolor.Controller
                     stringBuilder.Append(releaseIndefinalsMessage);
                     break;
 
-                case DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина:
+                case DBCommon.ManagerProcedureType.DeceasedDebtor:
                     stringBuilder.AppendFormat("Настоящим сообщаю, что {0} {1} от {2} по делу № {3} ",
                         determinationType, determinationLastName, date, manProcRow.verdict_id);
                     stringBuilder.AppendFormat("завершена процедура реализации имущества {0}.", debtorName);
@@ -1247,10 +1247,10 @@ namespace Interop.Elrolor.Controller
                     stringBuilder.Append(releaseIndefinalsMessage);
                     break;
 
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводства:
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводстваПоУпрощеннойПроцедуреОтсутствующегоДолжника:
-                case DBCommon.ManagerProcedureType.ПроцедураБанкротстваЮридическогоЛицаРеализующегоФинансовуюУслугу:
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводстваПоУпрощеннойПроцедуреОтсутствующегоДолжникаРеализующегоФинансовуюУслугу:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     // Company completion always prints a blank act date and ignores the date in
                     // procedureFinish.
                     stringBuilder.AppendFormat("Определением {0} от __.__.____ г. по делу № {1} ",
@@ -1331,14 +1331,14 @@ namespace Interop.Elrolor.Controller
             string procedureName = string.Empty;
             switch (procedureType)
             {
-                case DBCommon.ManagerProcedureType.ПроцедураВнешнегоУправления:
-                case DBCommon.ManagerProcedureType.ПроцедураВнешнегоУправленияБанкротстваЮридическогоЛицаРеализующегоФинансовуюУслугу:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
                     procedureName = "внешнего управления";
                     messageBuilder.Append("процедура ").Append(procedureName).Append(", введенная в отношении ");
                     messageBuilder.Append(debtorRow.name).Append(", продлена до ");
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаГражданина:
-                case DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                case DBCommon.ManagerProcedureType.DeceasedDebtor:
                     // The trailing space matters: the debtor name is appended directly after it.
                     procedureName = "процедуры реализации имущества ";
                     // Word order depends on whether a court act is cited: "срок процедуры ...
@@ -1373,8 +1373,8 @@ namespace Interop.Elrolor.Controller
                         messageBuilder.Append(" до ");
                     }
                     break;
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводстваПоУпрощеннойПроцедуреОтсутствующегоДолжника:
-                case DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводстваПоУпрощеннойПроцедуреОтсутствующегоДолжникаРеализующегоФинансовуюУслугу:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     procedureName = "конкурсного производства";
                     messageBuilder.Append("процедура ").Append(procedureName);
                     messageBuilder.Append(", открытая по упрощенной процедуре отсутствующего должника в отношении ");
@@ -1600,9 +1600,9 @@ namespace Interop.Elrolor.Controller
             string name = HRULE16;
             // For citizens the name is declined into the accusative. For companies the registered
             // name is used unchanged.
-            if (procType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаГражданина ||
-                procType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина ||
-                procType == DBCommon.ManagerProcedureType.ПроцедураРеструктуризацииДолгов) //если процедура реализации имущества гражданина или умершего или реструктуризация долгов
+            if (procType == DBCommon.ManagerProcedureType.PropertyRealization ||
+                procType == DBCommon.ManagerProcedureType.DeceasedDebtor ||
+                procType == DBCommon.ManagerProcedureType.DebtRestructuring) //если процедура реализации имущества гражданина или умершего или реструктуризация долгов
             {
                 if (!debtorRow.IsnameNull())
                 {
@@ -1658,7 +1658,7 @@ namespace Interop.Elrolor.Controller
             }
             // если процедура реализации имущества умершего гражданина
             // и должник снят с регистрации, вместо адреса выводится отметка о снятии с регистрации
-            if (procType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина)
+            if (procType == DBCommon.ManagerProcedureType.DeceasedDebtor)
             {
                 if (debtorRow.deregistred == true)
                 {
@@ -1702,7 +1702,7 @@ namespace Interop.Elrolor.Controller
 
                 // The deceased-citizen type uses a fixed genitive phrase instead of the
                 // procedure's stored padezh_name.
-                if (procType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина) // реализация имущества умершего
+                if (procType == DBCommon.ManagerProcedureType.DeceasedDebtor) // реализация имущества умершего
                 {
                     procedureDesc = "реализации имущества";
                 }
@@ -1715,8 +1715,8 @@ namespace Interop.Elrolor.Controller
             if (debtorRow != null && contactRow != null && manProcRow != null) //если данные заполнены
             {
                 var sbPersonalDetail = new StringBuilder();
-                if (procType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаГражданина ||
-                    procType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина) //если процедура реализации имущества гражданина и умершего
+                if (procType == DBCommon.ManagerProcedureType.PropertyRealization ||
+                    procType == DBCommon.ManagerProcedureType.DeceasedDebtor) //если процедура реализации имущества гражданина и умершего
                 {
                     var previousFIO = string.Empty;
                     if (!debtorRow.Isprevious_fio_listNull() && !string.IsNullOrEmpty(debtorRow.previous_fio_list))
@@ -1728,7 +1728,7 @@ namespace Interop.Elrolor.Controller
                         }
                     }
 
-                    if (procType == DBCommon.ManagerProcedureType.ПроцедураРеализацииИмуществаУмершегоГражданина)
+                    if (procType == DBCommon.ManagerProcedureType.DeceasedDebtor)
                     {
                         sbPersonalDetail.AppendFormat("дата рождения: {0}, место рождения: {1}, дата смерти: {2}, СНИЛС: {3}, ИНН {4}",
                             birthday,
@@ -1753,7 +1753,7 @@ namespace Interop.Elrolor.Controller
 
                     sbPersonalDetail.AppendFormat(", регистрация по месту жительства: {0}{1}", deptorPostAdress, previousFIO);
                 }
-                else if (procType == DBCommon.ManagerProcedureType.ПроцедураРеструктуризацииДолгов)
+                else if (procType == DBCommon.ManagerProcedureType.DebtRestructuring)
                 {
                     // Comparing with the placeholder detects a missing ОГРНИП, so a restructuring
                     // debtor without one shows only ИНН and address.

@@ -163,22 +163,22 @@ namespace OBVEVO.CaseBook.Procedures
             {
                 case "реструктуризация долгов":
                 case "рд":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.NDFL);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring);
                 case "реализация имущества":
                 case "ри":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.NDFL_TC);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization);
                 case "наблюдение":
                 case "н":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.N);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew);
                 case "конкурсное производство":
                 case "кп":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.KP);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew);
                 case "отсутствующий должник":
                 case "од":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.OTS);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew);
                 case "внешнее управление":
                 case "ву":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew);
                 default:
                     return null;
             }

@@ -454,23 +454,23 @@ namespace OBVEVO.CaseBook.Procedures
                 case "реструктуризация долгов":
                 case "рд":
                 case "реструктуризация долгов гражданина":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.Individual_Debt_Recovery);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring);
                 case "реализация имущества":
                 case "ри":
                 case "реализация имущества гражданина":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.Individual_Property_Realization);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization);
                 case "наблюдение":
                 case "н":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.Prelim_Research);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew);
                 case "конкурсное производство":
                 case "кп":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankruptcy_Procedure);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew);
                 case "отсутствующий должник":
                 case "од":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankruptcy_MissingDebtor);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew);
                 case "внешнее управление":
                 case "ву":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.External_Control);                
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew);                
             }
             return null;
         }

@@ -1105,10 +1105,10 @@ Namespace BO
           AppendChildNode(xmlDoc, nodroot, "n_manager", procedure.managertitle)
           ' The procedure itself, or its parent type, being con_gr or con_obyc makes the basis
           ' "Решение". All other procedures print "Определение".
-          If ManagerProcedureBO.DefineParentId(mngProcedure.procedure_id) = GetGuid(ManagerProcedureType.con_gr) _
-            OrElse mngProcedure.procedure_id = GetGuid(ManagerProcedureType.con_gr) OrElse _
-           ManagerProcedureBO.DefineParentId(mngProcedure.procedure_id) = GetGuid(ManagerProcedureType.con_obyc) _
-            OrElse mngProcedure.procedure_id = GetGuid(ManagerProcedureType.con_obyc) Then
+          If ManagerProcedureBO.DefineParentId(mngProcedure.procedure_id) = GetGuid(ManagerProcedureType.PropertyRealization) _
+            OrElse mngProcedure.procedure_id = GetGuid(ManagerProcedureType.PropertyRealization) OrElse _
+           ManagerProcedureBO.DefineParentId(mngProcedure.procedure_id) = GetGuid(ManagerProcedureType.CompetitiveProceedingsNew) _
+            OrElse mngProcedure.procedure_id = GetGuid(ManagerProcedureType.CompetitiveProceedingsNew) Then
 
             AppendChildNode(xmlDoc, nodroot, "app_found", "Решение")
           Else

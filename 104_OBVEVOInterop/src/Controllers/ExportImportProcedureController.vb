@@ -473,7 +473,7 @@ Namespace OBVEVO.Interop.Controllers
         Public Shared Sub FillDataInManagerProcedureRow(reader As XmlReader, manProcDS As ManagerProcedureDS, row As ManagerProcedureDS.ManagerProcedureRow)
             ' This is fetched once per call for the comparison in the appoint and deceased
             ' branches.
-            Dim newProcedureId As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.NewProcedure)
+            Dim newProcedureId As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
             Dim listColumns = manProcDS.ManagerProcedure.Columns.Cast(Of DataColumn)().ToList()
             While reader.Read() AndAlso reader.IsStartElement()
                 If Not reader.IsEmptyElement Then

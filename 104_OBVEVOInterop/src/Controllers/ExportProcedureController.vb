@@ -650,7 +650,7 @@ Namespace OBVEVO.Interop.Controllers
             ' Personal groups are added only for the two individual-debtor procedure types. This
             ' test compares procedureId with those two types directly, unlike the
             ' ProcedureForPhysical check in ExportDebtor.
-            If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Individual_Debtor) OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Individual_Debtor_without_assets) Then
+            If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
                 itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CashApartments))
                 itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CashResidentialHouse))
                 itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CashOtherRealEstate))
@@ -667,7 +667,7 @@ Namespace OBVEVO.Interop.Controllers
 
             ' Custom groups for a person are appended after the query. They are ItemGroup rows
             ' too, so the columns of itemGroupDs.ItemGroup fit them when they are written.
-            If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Individual_Debtor) OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Individual_Debtor_without_assets) Then
+            If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
                 Dim customGroupForPhysicPerson = BO.ItemGroupBO.GetCustomGroupForPhysicList()
                 itemGroupRows.AddRange(customGroupForPhysicPerson.ItemGroup.ToList)
             End If

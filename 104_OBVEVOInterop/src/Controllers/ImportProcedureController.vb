@@ -639,7 +639,7 @@ Namespace OBVEVO.Interop.Controllers
 					manprocRow.Setnewspaper_contact_idNull()
 				End If
 			End If
-			If manprocRow.procedure_id.Equals(GARTARO.Data.DBCommon.ManagerProcedureType.ManagerProcedureCancelled) OrElse manprocRow.procedure_id.Equals(GARTARO.Data.DBCommon.ManagerProcedureType.StateComplete) Then
+			If manprocRow.procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew)) OrElse manprocRow.procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Observation)) Then
 				If Not manprocRow.Issuggestion_reportNull AndAlso Not String.IsNullOrEmpty(manprocRow.suggestion_report) Then
 					manprocRow.suggestion_report = importProcedureData.ManagerProcedureDS.ManagerProcedure(0).suggestion_report
 				End If

@@ -867,21 +867,21 @@ namespace GARTARO.AutomationEFRSB.Controllers
         {
             switch (procedureType)
             {
-                case DBCommon.ManagerProcedureType.PKK:
-                case DBCommon.ManagerProcedureType.PROPERTY_REALIZATION:
+                case DBCommon.ManagerProcedureType.ObservationNew:
+                case DBCommon.ManagerProcedureType.Observation:
                     return ArbitralDecreeType.PUBLICATION_MSG_PUBL_ARBITRAL_DECREE_IF_ELEVEN_ENTERED;
-                case DBCommon.ManagerProcedureType.PKU:
-                case DBCommon.ManagerProcedureType.SANATION:
-                case DBCommon.ManagerProcedureType.CITIZEN_FINANCIAL_RECROUVEMENT:
-                case DBCommon.ManagerProcedureType.SMALL_BUSINESS:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     return ArbitralDecreeType.RECOGNITION_OF_DEBTOR_AS_BANKRUPT_IF_SEVENTEEN_ENTERED;
-                case DBCommon.ManagerProcedureType.EXTERNAL_MANAGEMENT:
-                case DBCommon.ManagerProcedureType.FINANCIAL_RECROUVEMENT:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
                     return ArbitralDecreeType.OF_PUBLICATION_MSG_PUBL_ARBITRAL_DECREE_IF_ONE_ENTERED;
-                case DBCommon.ManagerProcedureType.PKN:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
                     return ArbitralDecreeType.RECOGNITION_DEBTOR_BANKRUPT_INTRODUCTION_RESTRUCTURING_IF_EIGHTEEN_ENTERED;
-                case DBCommon.ManagerProcedureType.PKU_RESTRUCTURING:
-                case DBCommon.ManagerProcedureType.PKU_REALIZATION:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                case DBCommon.ManagerProcedureType.DeceasedDebtor:
                     return ArbitralDecreeType.RECOGNITION_OF_DEBTOR_AS_BANKRUPT_IF_NINETEEN_ENTERED;
                 default:
                     return ArbitralDecreeType.NONE;

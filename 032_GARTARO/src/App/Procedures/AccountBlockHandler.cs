@@ -56,8 +56,8 @@ namespace App.Procedures
             {
                 // Only these two procedure types offer the choice between today's date and an
                 // empty block date. All other types always clear the date.
-                if (viewState.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Реструктуризация)
-                    || viewState.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Наблюдение))
+                if (viewState.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
+                    || viewState.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew))
                 {
                     return ShowCustomMessageBoxAndMarkBlocked(debtorAccountsToMark);
                 }

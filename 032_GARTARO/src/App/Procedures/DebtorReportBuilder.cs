@@ -73,7 +73,7 @@ namespace App.Procedures
                 result.НаименованиеРод = row.name;
                 string postIndex = null;
                 // The postal index goes into the legal address only for these two procedure types.
-                if (mp_type == DBCommon.ManagerProcedureType.AbsentDebtorBankruptcy || mp_type == DBCommon.ManagerProcedureType.Bankruptcy)
+                if (mp_type == DBCommon.ManagerProcedureType.AbsentDebtorNew || mp_type == DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                 {
                     postIndex = row.Ispost_indexNull() ? null : row.post_index;
                 }

@@ -75,23 +75,23 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                                                 // the text starts with the debtor name.
                                                 switch (DBCommon.GetProcedureType(procedureId, null))
                                                 {
-                                                    case ManagerProcedureType.Bankruptcy:
-                                                    case ManagerProcedureType.ImitationBankruptcy:
-                                                    case ManagerProcedureType.BankruptcyWithoutProperty:
-                                                    case ManagerProcedureType.ImitationBankruptcyWithoutProperty:
+                                                    case ManagerProcedureType.CompetitiveProceedingsNew:
+                                                    case ManagerProcedureType.CompetitiveProceedings:
+                                                    case ManagerProcedureType.AbsentDebtorNew:
+                                                    case ManagerProcedureType.AbsentDebtor:
                                                         typeInitiator = "конкурсный управляющий";
                                                         break;
+                                                    case ManagerProcedureType.ObservationNew:
                                                     case ManagerProcedureType.Observation:
-                                                    case ManagerProcedureType.ObservationWithoutProperty:
                                                         typeInitiator = "временный управляющий";
                                                         break;
-                                                    case ManagerProcedureType.ExternalControl:
-                                                    case ManagerProcedureType.ExternalControlWithoutProperty:
+                                                    case ManagerProcedureType.ExternalManagementNew:
+                                                    case ManagerProcedureType.ExternalManagement:
                                                         typeInitiator = "внешний управляющий";
                                                         break;
-                                                    case ManagerProcedureType.DebtSettlement:
-                                                    case ManagerProcedureType.RealizationGoodsOfCitizen:
-                                                    case ManagerProcedureType.ProductionFinRecovery:
+                                                    case ManagerProcedureType.DebtRestructuring:
+                                                    case ManagerProcedureType.PropertyRealization:
+                                                    case ManagerProcedureType.DeceasedDebtor:
                                                         typeInitiator = "финансовый управляющий";
                                                         break;
                                                 }
@@ -988,14 +988,14 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             var caption = new StringBuilder();
             // Citizen procedures describe the debtor by birth data, SNILS and residence. All other
             // procedures use OGRN, INN and address.
-            if (procedureType == ManagerProcedureType.DebtSettlement || procedureType == ManagerProcedureType.RealizationGoodsOfCitizen || procedureType == ManagerProcedureType.ProductionFinRecovery)
+            if (procedureType == ManagerProcedureType.DebtRestructuring || procedureType == ManagerProcedureType.PropertyRealization || procedureType == ManagerProcedureType.DeceasedDebtor)
             {
-                if (procedureType == ManagerProcedureType.RealizationGoodsOfCitizen || procedureType == ManagerProcedureType.ProductionFinRecovery)
+                if (procedureType == ManagerProcedureType.PropertyRealization || procedureType == ManagerProcedureType.DeceasedDebtor)
                 {
                     debtorName = debtorFIORod;
                 }
 
-                if (procedureType.Equals(ManagerProcedureType.DebtSettlement))
+                if (procedureType.Equals(ManagerProcedureType.DebtRestructuring))
                 {
                     debtorName = debtorFIODat;
                 }
@@ -1032,7 +1032,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                 }
                 // The death date is included only for ProductionFinRecovery, falling back to the
                 // placeholder when it is not stored.
-                string dateDeath = procedureType == ManagerProcedureType.ProductionFinRecovery ? ", дата смерти: " + OBVEVO.Data.BO.ManagerProcedureBO.CheckDBNull(debtorRow, "date_death", "____________") : string.Empty;
+                string dateDeath = procedureType == ManagerProcedureType.DeceasedDebtor ? ", дата смерти: " + OBVEVO.Data.BO.ManagerProcedureBO.CheckDBNull(debtorRow, "date_death", "____________") : string.Empty;
 
                 debtorProp = string.Format("{0} (дата рождения: {1} г., место рождения: {2}{3}, СНИЛС {4}, ИНН {5}{6}{7}) ", debtorName, OBVEVO.Data.BO.ManagerProcedureBO.CheckDBNull(debtorRow, "date_birth", "____________"), OBVEVO.Data.BO.ManagerProcedureBO.CheckDBNull(debtorRow, "place_birth", "____________"), dateDeath, OBVEVO.Data.BO.ManagerProcedureBO.CheckDBNull(debtorRow, "snils", "________________"), OBVEVO.Data.BO.ManagerProcedureBO.CheckDBNull(debtorRow, "inn", "____________"), debtorAddr2, deptorPreviousFio);
             }
@@ -1053,27 +1053,27 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                               
             switch (procedureType)
             {
-                case ManagerProcedureType.ExternalControl:
-                case ManagerProcedureType.ExternalControlWithoutProperty:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     caption = new StringBuilder("введена процедура внешнего управления. ");
                     // Only these procedure types open with "в отношении" before the debtor
                     // details. The others start with a single space.
                     prep = " в отношении ";
                     break;
 
+                case ManagerProcedureType.ObservationNew:
                 case ManagerProcedureType.Observation:
-                case ManagerProcedureType.ObservationWithoutProperty:
                     caption = new StringBuilder("введена процедура наблюдения. ");
                     prep = " в отношении ";
                     break;
 
-                case ManagerProcedureType.DebtSettlement:
+                case ManagerProcedureType.DebtRestructuring:
                     caption = new StringBuilder("введена процедура реструктуризации долгов. ");
                     prep = " в отношении ";
 
                     break;
 
-                case ManagerProcedureType.RealizationGoodsOfCitizen:
+                case ManagerProcedureType.PropertyRealization:
                     // Agreement in gender follows the debtor's sex flag: "признан" for true,
                     // "признана" otherwise.
                     caption = deptor.sex
@@ -1081,12 +1081,12 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                             : new StringBuilder("признана несостоятельной (банкротом) и введена процедура реализации имущества гражданина. ");
                     break;
 
-                case ManagerProcedureType.ProductionFinRecovery:
+                case ManagerProcedureType.DeceasedDebtor:
                     caption = new StringBuilder(ManagerProcedureBO.GetDeceasedFoundation(managerProc, deptor) + " ");
                     break;
 
-                case ManagerProcedureType.BankruptcyWithoutProperty:
-                case ManagerProcedureType.ImitationBankruptcyWithoutProperty:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.AbsentDebtor:
                     caption = new StringBuilder("признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. ");
                     break;
 
@@ -1369,7 +1369,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             // computed below is used only in the documents paragraph.
             message.Append(Environment.NewLine + "Настоящим " + managerName + " уведомляет о проведении собрания работников, бывших работников " + OBVEVO.Common.StringUtils.GetTextToPadezh(deptor.name, Padezh.Предложный) + " в форме заочного голосования. Повестка дня собрания: " + Environment.NewLine);
 
-            if (procType.Equals(ManagerProcedureType.DebtSettlement) || procType.Equals(ManagerProcedureType.RealizationGoodsOfCitizen))
+            if (procType.Equals(ManagerProcedureType.DebtRestructuring) || procType.Equals(ManagerProcedureType.PropertyRealization))
             {
                 shortDeptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.Предложный);
             }
@@ -1417,7 +1417,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             ManagerProcedureType procType = ManagerTitleController.GetProcedureType(managerProc);
 
-            if (procType.Equals(ManagerProcedureType.DebtSettlement) || procType.Equals(ManagerProcedureType.RealizationGoodsOfCitizen))
+            if (procType.Equals(ManagerProcedureType.DebtRestructuring) || procType.Equals(ManagerProcedureType.PropertyRealization))
             {
                 shortDeptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.Предложный);
             }
@@ -1519,14 +1519,14 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             // Only these two citizen procedures use the citizen details here.
             // ProductionFinRecovery uses the organization details in this notice.
-            if (procedureType.Equals(ManagerProcedureType.DebtSettlement) || procedureType.Equals(ManagerProcedureType.RealizationGoodsOfCitizen))
+            if (procedureType.Equals(ManagerProcedureType.DebtRestructuring) || procedureType.Equals(ManagerProcedureType.PropertyRealization))
             {
-                if (procedureType.Equals(ManagerProcedureType.RealizationGoodsOfCitizen))
+                if (procedureType.Equals(ManagerProcedureType.PropertyRealization))
                 {
                     debtorName = debtorFIORod; 
                 }
 
-                if (procedureType.Equals(ManagerProcedureType.DebtSettlement))
+                if (procedureType.Equals(ManagerProcedureType.DebtRestructuring))
                 {
                     debtorName = debtorFIODat; 
                 }
@@ -1574,36 +1574,36 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             switch (procedureType)
             {
-                case ManagerProcedureType.ExternalControl:
-                case ManagerProcedureType.ExternalControlWithoutProperty:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     foundationINN = "введена процедура внешнего управления. ";
                     prep = " в отношении ";
                     break;
 
+                case ManagerProcedureType.ObservationNew:
                 case ManagerProcedureType.Observation:
-                case ManagerProcedureType.ObservationWithoutProperty:
                     foundationINN = "введена процедура наблюдения. ";
                     prep = " в отношении ";
                     break;
 
-                case ManagerProcedureType.DebtSettlement:
+                case ManagerProcedureType.DebtRestructuring:
                     foundationINN = "введена процедура реструктуризации долгов. ";
                     prep = " в отношении ";
 
                     break;
 
-                case ManagerProcedureType.RealizationGoodsOfCitizen:
+                case ManagerProcedureType.PropertyRealization:
                     foundationINN = deptor.sex
                             ? "признан несостоятельным (банкротом) и введена процедура реализации имущества гражданина. "
                             : "признана несостоятельной (банкротом) и введена процедура реализации имущества гражданина. ";
                     break;
 
-                case ManagerProcedureType.ProductionFinRecovery:
+                case ManagerProcedureType.DeceasedDebtor:
                     foundationINN = ManagerProcedureBO.GetDeceasedFoundation(managerProc, deptor) + " ";
                     break;
 
-                case ManagerProcedureType.BankruptcyWithoutProperty:
-                case ManagerProcedureType.ImitationBankruptcyWithoutProperty:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.AbsentDebtor:
                     foundationINN = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. ";
                     break;
 
@@ -1638,7 +1638,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             // ProductionFinRecovery is included here as well, so its result sentence uses the
             // declined full name even though the details above used OGRN and INN.
-            if (procedureType.Equals(ManagerProcedureType.DebtSettlement) || procedureType.Equals(ManagerProcedureType.RealizationGoodsOfCitizen) || procedureType.Equals(ManagerProcedureType.ProductionFinRecovery))
+            if (procedureType.Equals(ManagerProcedureType.DebtRestructuring) || procedureType.Equals(ManagerProcedureType.PropertyRealization) || procedureType.Equals(ManagerProcedureType.DeceasedDebtor))
             {
                 debtorName = debtorFIODat;
             }
@@ -1710,7 +1710,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             ManagerProcedureType procType = ManagerTitleController.GetProcedureType(managerProc);
 
             String shortDeptorName = String.Empty;
-            if (procType.Equals(ManagerProcedureType.DebtSettlement) || procType.Equals(ManagerProcedureType.RealizationGoodsOfCitizen))
+            if (procType.Equals(ManagerProcedureType.DebtRestructuring) || procType.Equals(ManagerProcedureType.PropertyRealization))
             {
                 shortDeptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.Предложный);
             }
@@ -1839,13 +1839,13 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             // not named here gets the standard bankruptcy wording.
             switch (procedureType)
             {
-                case ManagerProcedureType.ExternalControl:
-                case ManagerProcedureType.ExternalControlWithoutProperty:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     foundationINN = "введена процедура внешнего управления. ";
                     prep = " в отношении ";
                     break;
 
-                case ManagerProcedureType.BankruptcyWithoutProperty:
+                case ManagerProcedureType.AbsentDebtorNew:
                     foundationINN = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. ";
                     break;
 

@@ -190,7 +190,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                     string index = null;
                     // The postal index goes into the legal address only for external management
                     // and liquidation.
-                    if (procedureType == ManagerProcedureType.ExternalManagment || procedureType == ManagerProcedureType.Liquidation)
+                    if (procedureType == ManagerProcedureType.ExternalManagementNew || procedureType == ManagerProcedureType.AbsentDebtorNew)
                         index = drow.Ispost_indexNull() ? null : drow.post_index;
                     debtor_struct.Юридический_адрес = StrUtil.GetFullAddress(index, drow.Isregion1Null() ? null : drow.region1, drow.IscityNull() ? null : drow.city, drow.Isa_addressNull() ? null : drow.a_address);
                     debtor_struct.Почтовый_адрес = StrUtil.GetFullAddress(null, drow.Isregion2Null() ? null : drow.region2, drow.Iscity2Null() ? null : drow.city2, drow.Isa_address2Null() ? null : drow.a_address2);
@@ -753,15 +753,15 @@ namespace OBVEVO.CaseBook.Report.Xml
                 string notificationCreditorsData = string.Empty;
                 switch (OBVEVO.Data.DBCommon.GetProcedureType(manProcRow.procedure_id))
                 {
-                    case ManagerProcedureType.Bankroot:
+                    case ManagerProcedureType.CompetitiveProceedingsNew:
                         // The action ids for creditor notification differ by procedure type; any
                         // other type gets an empty notification text.
                         actionId = Util.ConvertLongToGuid(1146);
                         break;
-                    case ManagerProcedureType.Observation:
+                    case ManagerProcedureType.ObservationNew:
                         actionId = Util.ConvertLongToGuid(1162);
                         break;
-                    case ManagerProcedureType.FinancialRecovery:
+                    case ManagerProcedureType.DebtRestructuring:
                         actionId = Util.ConvertLongToGuid(1011);
                         break;
                     default:
@@ -789,7 +789,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                 // the number of creditors in the registry with the matching Russian plural ending,
                 // for example "Уведомлены 3 кредитора"; if that count is -1 because no first
                 // meeting is done, it is shown as is.
-                if (DBCommon.GetProcedureType(manProcRow.procedure_id) == ManagerProcedureType.FinancialRecovery && string.IsNullOrEmpty(notificationCreditorsData))
+                if (DBCommon.GetProcedureType(manProcRow.procedure_id) == ManagerProcedureType.DebtRestructuring && string.IsNullOrEmpty(notificationCreditorsData))
                 {
                     int notifiedCreditors = Convert.ToInt32(getIncludeCreditorCountInRegistry(manProcRow));
                     string ending = StringUtils.GetNumEnding(notifiedCreditors, new string[] { "Уведомлен {0} кредитор", "Уведомлены {0} кредитора", "Уведомлены {0} кредиторов" });
@@ -817,8 +817,8 @@ namespace OBVEVO.CaseBook.Report.Xml
 
                 switch (DBCommon.GetProcedureType(manProcRow.procedure_id))
                 {
-                    case ManagerProcedureType.Bankroot:
-                    case ManagerProcedureType.FinancialRecovery:
+                    case ManagerProcedureType.CompetitiveProceedingsNew:
+                    case ManagerProcedureType.DebtRestructuring:
                         // In bankruptcy and financial recovery the registry is counted as of the
                         // first held creditors' meeting; in observation and external management it
                         // is counted as of the current moment.
@@ -830,8 +830,8 @@ namespace OBVEVO.CaseBook.Report.Xml
                             includeCreditorCountInRegistry = (int)CreditorRegistryBO.GetIncludedCreditorCountByDate(manProcRow.manproc_id, registryDate);
                         }
                         break;
-                    case ManagerProcedureType.Observation:
-                    case ManagerProcedureType.ExternalManagment:
+                    case ManagerProcedureType.ObservationNew:
+                    case ManagerProcedureType.ExternalManagementNew:
                         registryDate = DateTime.Now;
                         includeCreditorCountInRegistry = (int)CreditorRegistryBO.GetIncludedCreditorCountByDate(manProcRow.manproc_id, registryDate);
                         break;

@@ -12,7 +12,7 @@ namespace App.Exchange
 		public static GARTARO.ReportPreviewPersonal.Report.Models.СведенияОРеестреТребованийКредиторов BuildReportFromProcedure(OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow procedure, bool isThousand, DateTime date)
 		{
 			CreditorClaimLoader loader = new CreditorClaimLoader(OBVEVO.Data.DB.g_Connection);
-			bool isRd = OBVEVO.Data.DBCommon.GetProcedureType(procedure.procedure_id, null) == OBVEVO.Data.DBCommon.ManagerProcedureType.RD;
+			bool isRd = OBVEVO.Data.DBCommon.GetProcedureType(procedure.procedure_id, null) == OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring;
 			List<ClaimExchange> list = loader.LoadCreditorClaims(procedure.manproc_id, date, isRd);
 			List<PaymentHistory> list2 = loader.LoadCreditorPayments(procedure.manproc_id, date, isRd);
 			List<TransactionRecord> list3 = AccountTransactionLoader.LoadAccountTransactions(OBVEVO.Data.DB.g_Connection, procedure.manproc_id);

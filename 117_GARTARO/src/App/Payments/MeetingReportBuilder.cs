@@ -134,9 +134,9 @@ namespace App.Payments
             // Only Person, Ip and NotSro debtors are natural persons. Their name is declined into
             // the dative case; organization names are used unchanged.
             if (procedureType is
-                    DBCommon.ManagerProcedureType.Person ||
-                procedureType == DBCommon.ManagerProcedureType.Ip
-                || procedureType == DBCommon.ManagerProcedureType.NotSro)
+                    DBCommon.ManagerProcedureType.PropertyRealization ||
+                procedureType == DBCommon.ManagerProcedureType.DebtRestructuring
+                || procedureType == DBCommon.ManagerProcedureType.DeceasedDebtor)
             {
                 DeclensionFIOInfo declension = DebtorDeclension.GetNameDeclension(debtor, null, null);
                 declinedDebtorName = DeclensionUtils.GetFullName(declension, Padezh.Datels);
@@ -312,7 +312,7 @@ namespace App.Payments
                 }
 
                 if (procedureType
-                        == DBCommon.ManagerProcedureType.Ip || procedureType == DBCommon.ManagerProcedureType.BankruptUnderObservation)
+                        == DBCommon.ManagerProcedureType.DebtRestructuring || procedureType == DBCommon.ManagerProcedureType.ObservationNew)
                 {
                     // Checking CreditorMeetingByInitiative here is reached only when this method
                     // is called with that type. CreateReport never passes it.
@@ -573,7 +573,7 @@ namespace App.Payments
                 }
 
                 if (buffer.ManagerProcedureType ==
-                        DBCommon.ManagerProcedureType.Ip
+                        DBCommon.ManagerProcedureType.DebtRestructuring
                     && assemblyType == AssemblyType.Creditor)
                 {
                     Собрание participantMeeting = new Собрание

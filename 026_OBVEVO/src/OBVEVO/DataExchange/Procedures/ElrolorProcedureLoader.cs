@@ -132,22 +132,22 @@ namespace OBVEVO.DataExchange.Procedures
             {
                 case "реструктуризация долгов":
                 case "рд":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеструктуризацииДолгов);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring);
                 case "реализация имущества":
                 case "ри":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеализацииИмущества);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization);
                 case "наблюдение":
                 case "н":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураНаблюдения);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew);
                 case "конкурсное производство":
                 case "кп":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураКонкурсногоПроизводства);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew);
                 case "отсутствующий должник":
                 case "од":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураОтсутствующегоДолжника);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew);
                 case "внешнее управление":
                 case "ву":
-                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураВнешнегоУправления);
+                    return DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew);
                 default:
                     return null;
             }

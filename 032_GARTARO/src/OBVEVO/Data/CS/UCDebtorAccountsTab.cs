@@ -356,20 +356,20 @@ namespace OBVEVO.Data.CS
         /// <param name="ProcedureType">Идентификатор типа текущей процедуры банкротства.</param>
         /// <returns>Значение, указывающее, нужно ли отображать кнопку "Карточки счетов".</returns>
         private bool IsNecessaryToShowDebtorCardsButton(System.Guid ProcedureType)
-            => ProcedureType == GetGuid(ManagerProcedureType.Bankruptcy) ||
-               ProcedureType == GetGuid(ManagerProcedureType.SupervisionBankruptcy);
+            => ProcedureType == GetGuid(ManagerProcedureType.CompetitiveProceedingsNew) ||
+               ProcedureType == GetGuid(ManagerProcedureType.PropertyRealization);
 
         /// <summary>
         /// The print button is hidden only for self-management. An unknown (empty) procedure type
         /// still shows it.
         /// </summary>
         private bool IsNecessaryToShowPrintDocButton(System.Guid ProcedureType) => 
-            !(ProcedureType == GetGuid(ManagerProcedureType.SelfManagement));
+            !(ProcedureType == GetGuid(ManagerProcedureType.ObservationNew));
 
         private bool IsProcedurePhysicalInternal(System.Guid ProcedureType)
-            => ProcedureType == GetGuid(ManagerProcedureType.SupervisionBankruptcy) ||
-               ProcedureType == GetGuid(ManagerProcedureType.Reorganization) ||
-               ProcedureType == GetGuid(ManagerProcedureType.Uzkm);
+            => ProcedureType == GetGuid(ManagerProcedureType.PropertyRealization) ||
+               ProcedureType == GetGuid(ManagerProcedureType.DebtRestructuring) ||
+               ProcedureType == GetGuid(ManagerProcedureType.DeceasedDebtor);
 
         /// <summary>
         /// Открывает форму создания нового счёта должника и возвращает данные для добавлени нового счёта в таблицу счетов.

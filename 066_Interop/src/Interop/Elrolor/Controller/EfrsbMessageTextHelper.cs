@@ -86,29 +86,29 @@ namespace Interop.Elrolor.Controller
             var sb = new StringBuilder();
             switch (procedureType)
             {
-                case ManagerProcedureType.BankrupcyObservation:
-                case ManagerProcedureType.ExBankrupcyObservation:
-                case ManagerProcedureType.ExBankrupcyKO:
+                case ManagerProcedureType.ObservationNew:
+                case ManagerProcedureType.Observation:
+                case ManagerProcedureType.DebtRestructuring:
                     {
                         sb.Append("Судебное заседание по рассмотрению дела о банкротстве назначено на");
                         break;
                     }
-                case ManagerProcedureType.ExBankrupcyFreshmansDischarge:
-                case ManagerProcedureType.BankrupcyFreshmansDischarge:
+                case ManagerProcedureType.DeceasedDebtor:
+                case ManagerProcedureType.PropertyRealization:
                     {
                         sb.Append("Судебное заседание по рассмотрению отчета финансового управляющего по результатам процедуры реализации имущества гражданина назначено на");
                         break;
                     }
-                case ManagerProcedureType.BankrupcyDischarge:
-                case ManagerProcedureType.BankrupcyTermFinish:
-                case ManagerProcedureType.ExBankrupcyDischarge:
-                case ManagerProcedureType.ExBankrupcyTermFinish:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.AbsentDebtor:
                     {
                         sb.Append("Судебное заседание по рассмотрению отчета конкурсного управляющего о результатах проведения конкурсного производства назначено на");
                         break;
                     }
-                case ManagerProcedureType.BankrupcyManag:
-                case ManagerProcedureType.ExBankrupcyManag:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     {
                         sb.Append("Судебное заседание по рассмотрению отчета внешнего управляющего о результатах проведения внешнего управления назначено на");
                         break;

@@ -255,26 +255,26 @@ namespace Interop.Elrolor.Controller
 
             switch (procType)
             {
-                case DBCommon.ManagerProcedureType.Supervision:
-                case DBCommon.ManagerProcedureType.Supervision_PO:
+                case DBCommon.ManagerProcedureType.ObservationNew:
+                case DBCommon.ManagerProcedureType.Observation:
                     // An acting manager is written in the genitive, "исполняющий обязанности
                     // временного управляющего". Otherwise it is nominative, "временный
                     // управляющий". Unknown procedure types give just "управляющий".
                     roleManager.Append(manProcRow.is_iomanager ? "временного" : "временный");
                     break;
-                case DBCommon.ManagerProcedureType.Procedure:
-                case DBCommon.ManagerProcedureType.Procedure_BDSS:
-                case DBCommon.ManagerProcedureType.Procedure_PO:
-                case DBCommon.ManagerProcedureType.Procedure_Legacy:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
+                case DBCommon.ManagerProcedureType.AbsentDebtor:
                     roleManager.Append(manProcRow.is_iomanager ? "конкурсного" : "конкурсный");
                     break;
-                case DBCommon.ManagerProcedureType.Foreign:
-                case DBCommon.ManagerProcedureType.Realization_BDSS:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
                     roleManager.Append(manProcRow.is_iomanager ? "внешнего" : "внешний");
                     break;
-                case DBCommon.ManagerProcedureType.BFO:
-                case DBCommon.ManagerProcedureType.BFO_BDSS:
-                case DBCommon.ManagerProcedureType.BFO_PO:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                case DBCommon.ManagerProcedureType.DeceasedDebtor:
                     roleManager.Append(manProcRow.is_iomanager ? "финансового" : "финансовый");
                     break;
                 default:

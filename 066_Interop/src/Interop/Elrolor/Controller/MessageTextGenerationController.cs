@@ -165,23 +165,23 @@ namespace Interop.Elrolor.Controller
             // beginProcedureText directly.
             switch (procedureType)
             {
-                case ManagerProcedureType.Bankrupt:
-                case ManagerProcedureType.BankruptInutility:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.CompetitiveProceedings:
                     beginProcedureText = "открыто конкурсное производство";
                     theCaseAbstractNumber = "признано несостоятельным (банкротом), ";
                     break;
-                case ManagerProcedureType.BankruptShortcut:
-                case ManagerProcedureType.BankruptShortcutInutility:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.AbsentDebtor:
                     beginProcedureText = "открыто конкурсное производство";
                     theCaseAbstractNumber = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, ";
                     break;
-                case ManagerProcedureType.Watching:
-                case ManagerProcedureType.WatchingInutility:
+                case ManagerProcedureType.ObservationNew:
+                case ManagerProcedureType.Observation:
                     beginProcedureText = "введена процедура наблюдения";
                     inRespectOfText = " в отношении ";
                     break;
-                case ManagerProcedureType.External:
-                case ManagerProcedureType.ExternalInutility:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     beginProcedureText = "введена процедура внешнего управления";
                     inRespectOfText = " в отношении ";
                     break;
@@ -189,13 +189,13 @@ namespace Interop.Elrolor.Controller
                     beginProcedureText = "введена процедура реструктуризации долгов";
                     inRespectOfText = " в отношении ";
                     break;
-                case ManagerProcedureType.BankruptCitizen:
+                case ManagerProcedureType.PropertyRealization:
                     // sex == true selects the masculine form, and false selects the feminine form.
                     beginProcedureText = debtorRow.sex ? "признан несостоятельным (банкротом) и введена процедура реализации имущества гражданина" : "признана несостоятельной (банкротом) и введена процедура реализации имущества гражданина";
                     break;
                 // The deceased case and any unlisted procedure type both take their wording from
                 // GetDeceasedFoundation.
-                case ManagerProcedureType.BankruptDead:
+                case ManagerProcedureType.DeceasedDebtor:
                     beginProcedureText = BO.ManagerProcedureBO.GetDeceasedFoundation(manProcRow, debtorRow);
                     break;
                 default:
@@ -225,8 +225,8 @@ namespace Interop.Elrolor.Controller
 
             //отделяем стоку для целей реализации имущества и реструктуризации долгов для коррректного формирования текстового макета
             if (procedureType == ManagerProcedureType.DebtRestructuring ||
-                procedureType == ManagerProcedureType.BankruptCitizen ||
-                procedureType == ManagerProcedureType.BankruptDead) //для всех физиков
+                procedureType == ManagerProcedureType.PropertyRealization ||
+                procedureType == ManagerProcedureType.DeceasedDebtor) //для всех физиков
             {
                 var manName = StringUtils.FullName(
                     debtorRow.Isfirst_nameNull() ? string.Empty : debtorRow.first_name,
@@ -236,7 +236,7 @@ namespace Interop.Elrolor.Controller
                 string name = string.Empty;
                 // For citizen and deceased cases the name is used undeclined. Only restructuring
                 // declines it into the genitive, because there it follows "в отношении".
-                if (procedureType == ManagerProcedureType.BankruptCitizen || procedureType == ManagerProcedureType.BankruptDead) name = manName == string.Empty ? HRULE12 : manName;
+                if (procedureType == ManagerProcedureType.PropertyRealization || procedureType == ManagerProcedureType.DeceasedDebtor) name = manName == string.Empty ? HRULE12 : manName;
 
                 if (procedureType == ManagerProcedureType.DebtRestructuring)
                 {
@@ -263,7 +263,7 @@ namespace Interop.Elrolor.Controller
                     );
                 sb.AppendFormat(", место рождения: {0}", debtorRow.Isplace_birthNull() ? HRULE12 : debtorRow.place_birth);
 
-                if (procedureType == ManagerProcedureType.BankruptDead)
+                if (procedureType == ManagerProcedureType.DeceasedDebtor)
                     sb.AppendFormat(", дата смерти: {0} г.",
                         debtorRow.Isdate_deathNull() ? HRULE12 : debtorRow.date_death.ToShortDateString()
                         );
@@ -288,7 +288,7 @@ namespace Interop.Elrolor.Controller
                               StringUtils.Address(debtorRow.post_index, debtorRow.region1, debtorRow.city, debtorRow.a_address, StringUtils.AddressForm.Short);
 
                 // A deregistered deceased debtor overrides whichever address was chosen above.
-                if (procedureType == ManagerProcedureType.BankruptDead && debtorRow.deregistred)
+                if (procedureType == ManagerProcedureType.DeceasedDebtor && debtorRow.deregistred)
                     address = ", адрес регистрации по месту жительства: снят с регистрации в связи со смертью";
 
                 sb.Append(address);
@@ -675,22 +675,22 @@ namespace Interop.Elrolor.Controller
             // cases add it only when a session date is stored.
             switch (procedureType)
             {
-                case ManagerProcedureType.Watching:
-                case ManagerProcedureType.WatchingInutility:
+                case ManagerProcedureType.ObservationNew:
+                case ManagerProcedureType.Observation:
                     t.AppendLine();
                     t.Append("Для целей участия в первом собрании кредиторов требования принимаются в течение тридцати календарных дней с даты опубликования сообщения о введении в отношении " + debtorRow.name + " наблюдения в газете «Коммерсантъ». " + correspondenceText).AppendLine();
                     t.AppendFormat("Судебное заседание по рассмотрению дела о банкротстве назначено на {0}.", sessionText);
                     break;
-                case ManagerProcedureType.Bankrupt:
-                case ManagerProcedureType.BankruptShortcut:
-                case ManagerProcedureType.BankruptInutility:
-                case ManagerProcedureType.BankruptShortcutInutility:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.AbsentDebtor:
                     t.AppendLine();
                     t.Append("Реестр требований кредиторов подлежит закрытию " + registryCloseDate + " (по истечении двух месяцев с даты опубликования сообщения об открытии конкурсного производства в отношении " + StringUtils.GetTextToPadezh(debtorRow.name, Padezh.Родительный) + " в газете «Коммерсантъ»). " + correspondenceText);
                     if (efrsbMessageSettingsInfo.ShowDateNextCourtHearing) TextExtensions.AppendNextCourtHearing(t, manProcRow, contactRow.Contact[0]);
                     break;
-                case ManagerProcedureType.External:
-                case ManagerProcedureType.ExternalInutility:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     if (efrsbMessageSettingsInfo.ShowDateNextCourtHearing) TextExtensions.AppendNextCourtHearing(t, manProcRow, contactRow.Contact[0]);
                     break;
                 case ManagerProcedureType.DebtRestructuring:
@@ -699,8 +699,8 @@ namespace Interop.Elrolor.Controller
                     t.Append("Для целей включения в реестр требований кредиторов и участия в первом собрании кредиторов требования принимаются в течение двух месяцев с даты опубликования сообщения о введении в отношении " + restructuringDebtorName + " реструктуризации долгов в газете «Коммерсантъ». " + correspondenceText).AppendLine();
                     t.AppendFormat("Судебное заседание по рассмотрению дела о банкротстве назначено на {0}.", sessionText);
                     break;
-                case ManagerProcedureType.BankruptCitizen:
-                case ManagerProcedureType.BankruptDead:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     var citizenDebtorName = TextExtensions.FormatByCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Родительный);
                     t.AppendLine();
                     t.Append("Реестр требований кредиторов подлежит закрытию " + registryCloseDate + " (по истечении двух месяцев с даты опубликования сообщения о введении реализации имущества " + citizenDebtorName + " в газете «Коммерсантъ»). " + correspondenceText);
@@ -831,17 +831,17 @@ namespace Interop.Elrolor.Controller
                     t.AppendFormat("Настоящим сообщаю, что определением {0} от __.__.____ г. по делу № {1} ", judgeDeclensioned, manProcRow.verdict_id);
                     t.AppendFormat("завершена процедура реструктуризации долгов {0}.", debtorString);
                     break;
-                case ManagerProcedureType.BankruptCitizen:
-                case ManagerProcedureType.BankruptDead:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     t.AppendFormat("Настоящим сообщаю, что определением {0} от __.__.____ г. по делу № {1} ", judgeDeclensioned, manProcRow.verdict_id);
                     t.AppendFormat("завершена процедура реализации имущества {0}.", debtorString);
                     t.AppendLine().AppendLine();
                     t.AppendFormat("{0} освобождается от дальнейшего исполнения требований кредиторов, в том числе требований кредиторов, не заявленных при введении реализации имущества гражданина.", debtorFullName);
                     break;
-                case ManagerProcedureType.Bankrupt:
-                case ManagerProcedureType.BankruptShortcut:
-                case ManagerProcedureType.BankruptInutility:
-                case ManagerProcedureType.BankruptShortcutInutility:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.AbsentDebtor:
                     t.AppendFormat("Определением {0} от __.__.____ г. по делу № {1} ", judgeDeclensioned, manProcRow.verdict_id);
                     t.AppendFormat("процедура конкурсного производства в отношении  {0} завершена.", debtorRow.name);
                     break;
@@ -1092,14 +1092,14 @@ namespace Interop.Elrolor.Controller
             string procedureName;
             switch (procedureType)
             {
-                case ManagerProcedureType.External:
-                case ManagerProcedureType.ExternalInutility:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     procedureName = "внешнего управления";
                     t.Append("процедура ").Append(procedureName).Append(", введенная в отношении ");
                     t.Append(debtorRow.name).Append(", продлена до ");
                     break;
-                case ManagerProcedureType.BankruptCitizen:
-                case ManagerProcedureType.BankruptDead:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     // The trailing space is part of the name, so the debtor's name follows it
                     // directly. The same text reappears later in the hearing sentence.
                     procedureName = "процедуры реализации имущества ";
@@ -1122,8 +1122,8 @@ namespace Interop.Elrolor.Controller
                     if (string.IsNullOrWhiteSpace(courtDocDate)) t.Append(" продлен до ");
                     else t.Append(" до ");
                     break;
-                case ManagerProcedureType.BankruptShortcut:
-                case ManagerProcedureType.BankruptShortcutInutility:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.AbsentDebtor:
                     procedureName = "конкурсного производства";
                     t.Append("процедура ").Append(procedureName);
                     t.Append(", открытая по упрощенной процедуре отсутствующего должника в отношении ");
@@ -1311,8 +1311,8 @@ namespace Interop.Elrolor.Controller
             var debtorString = HRULE16;
             // For individual procedures the debtor name is declined into the genitive. For
             // organisations the stored name is used as it is.
-            if (procedureType == ManagerProcedureType.BankruptCitizen ||
-                procedureType == ManagerProcedureType.BankruptDead ||
+            if (procedureType == ManagerProcedureType.PropertyRealization ||
+                procedureType == ManagerProcedureType.DeceasedDebtor ||
                 procedureType == ManagerProcedureType.DebtRestructuring)
             {
                 if (!debtorRow.IsnameNull())
@@ -1357,7 +1357,7 @@ namespace Interop.Elrolor.Controller
                 address = StringUtils.Address(debtorRow.post_index, debtorRow.region1, debtorRow.city, debtorRow.a_address, StringUtils.AddressForm.Short);
 
             // A deregistered deceased debtor replaces the address with the deregistration wording.
-            if (procedureType == ManagerProcedureType.BankruptDead && debtorRow.deregistred)
+            if (procedureType == ManagerProcedureType.DeceasedDebtor && debtorRow.deregistred)
                 address = "снят с регистрации в связи со смертью";
 
             var managerRegardingString = HRULE12;
@@ -1388,7 +1388,7 @@ namespace Interop.Elrolor.Controller
                 // For a deceased debtor the procedure name is fixed. Otherwise the declined name
                 // comes from the procedure catalogue, and it stays empty when the procedure is not
                 // found.
-                if (procedureType == ManagerProcedureType.BankruptDead)
+                if (procedureType == ManagerProcedureType.DeceasedDebtor)
                     procedureNamePadezh = "реализации имущества";
                 else
                     procedureNamePadezh = proceduresRow.Procedure[0].padezh_name;
@@ -1397,7 +1397,7 @@ namespace Interop.Elrolor.Controller
             #endregion
             if (debtorRow != null && contactRow != null && manProcRow != null)
             {
-                if(procedureType == ManagerProcedureType.BankruptCitizen || procedureType == ManagerProcedureType.BankruptDead)
+                if(procedureType == ManagerProcedureType.PropertyRealization || procedureType == ManagerProcedureType.DeceasedDebtor)
                 {
                     string additional_information = string.Empty;
                     if (!debtorRow.Isprevious_fio_listNull() && !string.IsNullOrEmpty(debtorRow.previous_fio_list))
@@ -1407,7 +1407,7 @@ namespace Interop.Elrolor.Controller
                     }
 
                     var extra_detail_about_debtor = new StringBuilder();
-                    if (procedureType == ManagerProcedureType.BankruptDead)
+                    if (procedureType == ManagerProcedureType.DeceasedDebtor)
                         extra_detail_about_debtor.AppendFormat("дата рождения: {0}, место рождения: {1}, дата смерти: {2}, СНИЛС: {3}, ИНН {4}",
                         dateBirth, placeBirth, dateDeath, snils, inn);
                     else

@@ -37,7 +37,7 @@ namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
         private string GetStartSum()
         {
             // NonMembers procedures never carry a book value, so the field stays empty.
-            if (procedureType == DBCommon.ManagerProcedureType.NonMembers)
+            if (procedureType == DBCommon.ManagerProcedureType.DebtRestructuring)
                 return string.Empty;
 
             string val = string.Empty;
@@ -68,8 +68,8 @@ namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
         {
             // The analysis action is looked up by priority: 21 for ArbitrConsumer and
             // ArbitrGrajdanin procedures, 13 for every other type.
-            int priority = procedureType == DBCommon.ManagerProcedureType.ArbitrConsumer ||
-                procedureType == DBCommon.ManagerProcedureType.ArbitrGrajdanin ? 21 : 13;
+            int priority = procedureType == DBCommon.ManagerProcedureType.Observation ||
+                procedureType == DBCommon.ManagerProcedureType.ObservationNew ? 21 : 13;
             var actionData = ActionBO.GetByProcedureIdAndPriority(managerProcedure.procedure_id, priority);
             if (actionData.Action.Count > 0)
             {

@@ -73,7 +73,7 @@ namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
 
                 string manProc = string.Empty;
                 // The procedure name column stays empty for the Empty procedure type.
-                if (!DBCommon.CheckProcedureType(_procType, DBCommon.ManagerProcedureType.Empty))
+                if (!DBCommon.CheckProcedureType(_procType, DBCommon.ManagerProcedureType.DebtRestructuring))
                 {
                     manProc = GetProcedureName(manRow, creditor);
                 }
@@ -276,7 +276,7 @@ namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
                     // grammatical case, and grouped per contact into a single row carrying
                     // standard wording. The isLast check compares the count with a counter shared
                     // across all three award lists.
-                    getSumClaim(row.ToList(), ref num, ref num2, retDataTable, "Вознаграждение временного управляющего", list.Count == num3 && (DBCommon.CheckProcedureType(_procType, DBCommon.ManagerProcedureType.SpecBaseProceduring) || DBCommon.CheckProcedureType(_procType, DBCommon.ManagerProcedureType.Bankruptcy)));
+                    getSumClaim(row.ToList(), ref num, ref num2, retDataTable, "Вознаграждение временного управляющего", list.Count == num3 && (DBCommon.CheckProcedureType(_procType, DBCommon.ManagerProcedureType.ObservationNew) || DBCommon.CheckProcedureType(_procType, DBCommon.ManagerProcedureType.Observation)));
                     num3++;
                 }
                 var list2 = (from f in table

@@ -325,13 +325,13 @@ namespace GARTARO.ReportPreviewPersonal.Models
         /// Physical, RD and UD all count as a physical-person procedure. IsThousand depends on this
         /// grouping.
         /// </summary>
-        public bool IsPhysical => ManagerProcedureType == ManagerProcedureType.Physical ||
-            ManagerProcedureType == ManagerProcedureType.RD ||
-            ManagerProcedureType == ManagerProcedureType.UD;
+        public bool IsPhysical => ManagerProcedureType == ManagerProcedureType.PropertyRealization ||
+            ManagerProcedureType == ManagerProcedureType.DebtRestructuring ||
+            ManagerProcedureType == ManagerProcedureType.DeceasedDebtor;
 
-        public bool IsUD => ManagerProcedureType == ManagerProcedureType.UD;
-        public bool IsRD => ManagerProcedureType == ManagerProcedureType.RD;
-        public bool IsRI => ManagerProcedureType == ManagerProcedureType.Physical;
+        public bool IsUD => ManagerProcedureType == ManagerProcedureType.DeceasedDebtor;
+        public bool IsRD => ManagerProcedureType == ManagerProcedureType.DebtRestructuring;
+        public bool IsRI => ManagerProcedureType == ManagerProcedureType.PropertyRealization;
 
         public bool IsThousand => GenerationParametersReportHelper.IsThousand(IsPhysical);
 

@@ -199,8 +199,8 @@ namespace GARTARO.Data.CS.Auction
             }
             var curManagerProcedure = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure[0];
             // Personal items are added only for the two individual-debtor procedure types.
-            if (DBCommon.CheckProcedureType(curManagerProcedure.procedure_id, DBCommon.ManagerProcedureType.Fiz) ||
-                DBCommon.CheckProcedureType(curManagerProcedure.procedure_id, DBCommon.ManagerProcedureType.FizReal))
+            if (DBCommon.CheckProcedureType(curManagerProcedure.procedure_id, DBCommon.ManagerProcedureType.DebtRestructuring) ||
+                DBCommon.CheckProcedureType(curManagerProcedure.procedure_id, DBCommon.ManagerProcedureType.PropertyRealization))
             {
                 var listItemPersons = ItemListBO.GetItemListForIG(manProcId).ItemList;
                 foreach (ItemListDS.ItemListRow curItem in listItemPersons)

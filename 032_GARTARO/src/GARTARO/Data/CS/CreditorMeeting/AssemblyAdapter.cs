@@ -1432,23 +1432,23 @@ namespace GARTARO.Data.CS.CreditorMeeting
             var proceduteType = GetProcedureType(managerProc.procedure_id);
             switch (proceduteType)
             {
-                case ManagerProcedureType.CompetitionProcedure:
-                case ManagerProcedureType.SimplifiedCompetitionStellarProcedure:
-                case ManagerProcedureType.SimplifiedCompetitionAbsentProcedure:
-                case ManagerProcedureType.SimplifiedСompetitionPrivateProcedure:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.AbsentDebtor:
                     managerTitle = "конкурсный управляющий";
                     break;
-                case ManagerProcedureType.ObservationProcedure:
-                case ManagerProcedureType.ObservationProcedureSimplified:
+                case ManagerProcedureType.Observation:
+                case ManagerProcedureType.ObservationNew:
                     managerTitle = "временный управляющий";
                     break;
-                case ManagerProcedureType.ExternalProcedure:
-                case ManagerProcedureType.ExternalProcedureSimplified:
+                case ManagerProcedureType.ExternalManagement:
+                case ManagerProcedureType.ExternalManagementNew:
                     managerTitle = "внешний управляющий";
                     break;
-                case ManagerProcedureType.Restructurisation:
-                case ManagerProcedureType.Implementation:
-                case ManagerProcedureType.DeceasedDebt:
+                case ManagerProcedureType.DebtRestructuring:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     managerTitle = "финансовый управляющий";
                     break;
                 default:
@@ -1612,21 +1612,21 @@ namespace GARTARO.Data.CS.CreditorMeeting
             var manProcType = GetProcedureType(manprocId);
             switch (manProcType)
             {
-                case ManagerProcedureType.ObservationProcedure:
-                case ManagerProcedureType.ObservationProcedureSimplified:
+                case ManagerProcedureType.Observation:
+                case ManagerProcedureType.ObservationNew:
                     return "временный";
-                case ManagerProcedureType.CompetitionProcedure:
-                case ManagerProcedureType.SimplifiedCompetitionStellarProcedure:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
                     return "конкурсный";
-                case ManagerProcedureType.ExternalProcedure:
-                case ManagerProcedureType.ExternalProcedureSimplified:
+                case ManagerProcedureType.ExternalManagement:
+                case ManagerProcedureType.ExternalManagementNew:
                     return "внешний";
-                case ManagerProcedureType.SimplifiedCompetitionAbsentProcedure:
-                case ManagerProcedureType.SimplifiedСompetitionPrivateProcedure:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.AbsentDebtor:
                     return "конкурсный";
-                case ManagerProcedureType.Restructurisation:
-                case ManagerProcedureType.Implementation:
-                case ManagerProcedureType.DeceasedDebt:
+                case ManagerProcedureType.DebtRestructuring:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     return "финансовый";
                 default: break;
             }
@@ -1806,23 +1806,23 @@ namespace GARTARO.Data.CS.CreditorMeeting
                                 var managerProcType = GetProcedureType(procedureId);
                                 switch (managerProcType)
                                 {
-                                    case ManagerProcedureType.CompetitionProcedure:
-                                    case ManagerProcedureType.SimplifiedCompetitionStellarProcedure:
-                                    case ManagerProcedureType.SimplifiedCompetitionAbsentProcedure:
-                                    case ManagerProcedureType.SimplifiedСompetitionPrivateProcedure:
+                                    case ManagerProcedureType.CompetitiveProceedings:
+                                    case ManagerProcedureType.CompetitiveProceedingsNew:
+                                    case ManagerProcedureType.AbsentDebtorNew:
+                                    case ManagerProcedureType.AbsentDebtor:
                                         msg = "конкурсный управляющий";
                                         break;
-                                    case ManagerProcedureType.ObservationProcedure:
-                                    case ManagerProcedureType.ObservationProcedureSimplified:
+                                    case ManagerProcedureType.Observation:
+                                    case ManagerProcedureType.ObservationNew:
                                         msg = "временный управляющий";
                                         break;
-                                    case ManagerProcedureType.ExternalProcedure:
-                                    case ManagerProcedureType.ExternalProcedureSimplified:
+                                    case ManagerProcedureType.ExternalManagement:
+                                    case ManagerProcedureType.ExternalManagementNew:
                                         msg = "внешний управляющий";
                                         break;
-                                    case ManagerProcedureType.Restructurisation:
-                                    case ManagerProcedureType.Implementation:
-                                    case ManagerProcedureType.DeceasedDebt:
+                                    case ManagerProcedureType.DebtRestructuring:
+                                    case ManagerProcedureType.PropertyRealization:
+                                    case ManagerProcedureType.DeceasedDebtor:
                                         msg = "финансовый управляющий";
                                         break;
                                     default:
@@ -2056,16 +2056,16 @@ namespace GARTARO.Data.CS.CreditorMeeting
             var nameDatel = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Datelniy);
             var manProcType = GetProcedureType(managerProc.procedure_id);
 
-            if (manProcType == ManagerProcedureType.Restructurisation ||
-                manProcType == ManagerProcedureType.Implementation ||
-                manProcType == ManagerProcedureType.DeceasedDebt)
+            if (manProcType == ManagerProcedureType.DebtRestructuring ||
+                manProcType == ManagerProcedureType.PropertyRealization ||
+                manProcType == ManagerProcedureType.DeceasedDebtor)
             {
-                if (manProcType == ManagerProcedureType.Implementation ||
-                    manProcType == ManagerProcedureType.DeceasedDebt)
+                if (manProcType == ManagerProcedureType.PropertyRealization ||
+                    manProcType == ManagerProcedureType.DeceasedDebtor)
                 {
                     name = nameImen;
                 }
-                if (manProcType.Equals(ManagerProcedureType.Restructurisation))
+                if (manProcType.Equals(ManagerProcedureType.DebtRestructuring))
                 {
                     name = nameDatel;
                 }
@@ -2107,7 +2107,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 nameDat = name + " (дата рождения: " +
                     ManagerProcedureBO.CheckDBNull(deptor, "date_birth", "____________") + " г., " +
                     "место рождения: " + ManagerProcedureBO.CheckDBNull(deptor, "place_birth", "____________") +
-                    (manProcType == ManagerProcedureType.DeceasedDebt ? ", дата смерти: " +
+                    (manProcType == ManagerProcedureType.DeceasedDebtor ? ", дата смерти: " +
                     ManagerProcedureBO.CheckDBNull(deptor, "date_death", "____________") : "") + ", " +
                     "СНИЛС " + ManagerProcedureBO.CheckDBNull(deptor, "snils", "________________") + ", " +
                     "ИНН " + ManagerProcedureBO.CheckDBNull(deptor, "inn", "____________") + additionalInfoRI + prevFIO + ") ";
@@ -2119,8 +2119,8 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     "адрес: " + address + ") ";
             }
 
-            if (manProcType.Equals(ManagerProcedureType.ExternalProcedure) ||
-                manProcType.Equals(ManagerProcedureType.ExternalProcedureSimplified))
+            if (manProcType.Equals(ManagerProcedureType.ExternalManagement) ||
+                manProcType.Equals(ManagerProcedureType.ExternalManagementNew))
             {
                 firstLine = "введена процедура внешнего управления. ";
                 // The prefix letter is lower case when foundation text has already been written,
@@ -2131,8 +2131,8 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 managerTitle = "внешний управляющий";
                 relationText = " в отношении ";
             }
-            else if (manProcType.Equals(ManagerProcedureType.ObservationProcedure) ||
-                     manProcType.Equals(ManagerProcedureType.ObservationProcedureSimplified))
+            else if (manProcType.Equals(ManagerProcedureType.Observation) ||
+                     manProcType.Equals(ManagerProcedureType.ObservationNew))
             {
                 firstLine = "введена процедура наблюдения. ";
                 au.AppendFormat("{0}ременным управляющим утвержден{1} ", au.Length > 0 ? "в" : "В", manager.sex ? string.Empty : "а");
@@ -2140,7 +2140,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 managerTitle = "временный управляющий";
                 relationText = " в отношении ";
             }
-            else if (manProcType.Equals(ManagerProcedureType.Restructurisation))
+            else if (manProcType.Equals(ManagerProcedureType.DebtRestructuring))
             {
                 firstLine = "введена процедура реструктуризации долгов. ";
                 au.AppendFormat("{0}инансовым управляющим утвержден{1} ", au.Length > 0 ? "ф" : "Ф", manager.sex ? string.Empty : "а");
@@ -2148,21 +2148,21 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 managerTitle = "финансовый управляющий";
                 relationText = " в отношении ";
             }
-            else if (manProcType.Equals(ManagerProcedureType.Implementation))
+            else if (manProcType.Equals(ManagerProcedureType.PropertyRealization))
             {
                 firstLine = (!deptor.sex ? "признана несостоятельной" : "признан несостоятельным") + " (банкротом)" + " и введена процедура реализации имущества гражданина. ";
                 au.AppendFormat("{0}инансовым управляющим утвержден{1} ", au.Length > 0 ? "ф" : "Ф", manager.sex ? string.Empty : "а");
                 typeAU = "финансовому управляющему";
                 managerTitle = "финансовый управляющий";
             }
-            else if (manProcType == ManagerProcedureType.DeceasedDebt)
+            else if (manProcType == ManagerProcedureType.DeceasedDebtor)
             {
                 firstLine = ManagerProcedureBO.GetDeceasedFoundation(managerProc, deptor) + ". ";
                 au.Append(string.Format("{0}инансовым управляющим утвержден{1} ", (au.Length > 0 ? "ф" : "Ф"), (manager.sex ? string.Empty : "а")));
                 typeAU = "финансовому управляющему";
                 managerTitle = "финансовый управляющий";
             }
-            else if (manProcType.Equals(ManagerProcedureType.SimplifiedCompetitionAbsentProcedure))
+            else if (manProcType.Equals(ManagerProcedureType.AbsentDebtorNew))
             {
                 firstLine = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. ";
                 au.AppendFormat("{0}онкурсным управляющим утвержден{1} ", au.Length > 0 ? "к" : "К", manager.sex ? string.Empty : "а");

@@ -915,7 +915,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                         }
                         else
                         if (item.названиеВопроса.StartsWith("Отчет финансового управляющего")
-                            && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Restructuring)))
+                            && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)))
                         {
                             reportText = managerTitle + " ознакомил присутствующих с отчетом о своей деятельности и о ходе проведения процедуры реструктуризации долгов в отношении " +
                                 ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.РодительныйПадеж, deptorRow.sex == false)
@@ -923,7 +923,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                         }
                         else
                         if (item.названиеВопроса.StartsWith("Отчет финансового управляющего")
-                            && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.RealizationProperty)))
+                            && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)))
                         {
                             reportText = managerTitle + " ознакомил присутствующих с отчетом о своей деятельности и о ходе проведения процедуры реализации имущества в отношении " +
                                 ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.РодительныйПадеж, deptorRow.sex == false)
@@ -933,7 +933,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                         if (item.названиеВопроса.StartsWith("Отчет финансового управляющего")
                             && assemblyType == AssemblyType.ForCreditors
                                 && !assembly.IsAbsentee
-                            && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.IndividualBankruptcy)))
+                            && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)))
                         {
                             reportText = "Финансовый управляющий ознакомил присутствующих с отчетом о своей деятельности и о ходе проведения процедуры реализации имущества в отношении " +
                                 ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.РодительныйПадеж, deptorRow.sex == false)

@@ -62,7 +62,7 @@ namespace GARTARO.Data.CS.EFRSB
 			DBCommon.ManagerProcedureType procType = DBCommon.GetProcedureType(_procedureId);
 			// Only these three procedure types ask for the financial-analysis year. For every
 			// other type the report data is built without it.
-			bool withFinAnalysisYear = (procType == DBCommon.ManagerProcedureType.ActionsOfDebtor || procType == DBCommon.ManagerProcedureType.Rehab || procType == DBCommon.ManagerProcedureType.BankruptcyAgreement);
+			bool withFinAnalysisYear = (procType == DBCommon.ManagerProcedureType.PropertyRealization || procType == DBCommon.ManagerProcedureType.DebtRestructuring || procType == DBCommon.ManagerProcedureType.DeceasedDebtor);
 
 			ReportModelEFRSB reportModel = ReportData.GetReportData(_manProcId, withFinAnalysisYear);
 			ReportGeneration reportCreator = new ReportGeneration(_manProcId, _debtorId);
@@ -93,24 +93,24 @@ namespace GARTARO.Data.CS.EFRSB
 			// the action with a short code for the procedure type.
 			switch (DBCommon.GetProcedureType(_procedureId))
 			{
-				case DBCommon.ManagerProcedureType.FinansWork:
-				case DBCommon.ManagerProcedureType.BUAdministratWork:
+				case DBCommon.ManagerProcedureType.Observation:
+				case DBCommon.ManagerProcedureType.ObservationNew:
 				{
 					label = String.Format("{0} - Н", action);
 					break;
 				}
-				case DBCommon.ManagerProcedureType.ConductOfSale:
-				case DBCommon.ManagerProcedureType.KDAdministratWork:
+				case DBCommon.ManagerProcedureType.CompetitiveProceedings:
+				case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
 				{
 					label = String.Format("{0} - КП", action);
 					break;
 				}
-				case DBCommon.ManagerProcedureType.Rehab:
+				case DBCommon.ManagerProcedureType.DebtRestructuring:
 				{
 					label = String.Format("{0} - РД", action);
 					break;
 				}
-				case DBCommon.ManagerProcedureType.ActionsOfDebtor:
+				case DBCommon.ManagerProcedureType.PropertyRealization:
 				{
 					label = String.Format("{0} - РИ", action);
 					break;

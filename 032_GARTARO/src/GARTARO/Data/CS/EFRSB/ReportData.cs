@@ -269,21 +269,21 @@ namespace GARTARO.Data.CS.EFRSB
         {
             switch (type)
             {
-                case ManagerProcedureType.GrazhdanBankruptcy:
-                case ManagerProcedureType.FirmBankruptcy:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     return "Реализация имущества";
-                case ManagerProcedureType.DolzhnikMirovoeSoglashenie:
+                case ManagerProcedureType.DebtRestructuring:
                     return "Реструктуризация долгов";
-                case ManagerProcedureType.FirmObservationStage:
-                case ManagerProcedureType.FirmObservationStage2:
+                case ManagerProcedureType.Observation:
+                case ManagerProcedureType.ObservationNew:
                     return "Наблюдение";
-                case ManagerProcedureType.LikvidationProcedureFirm:
-                case ManagerProcedureType.RealiazaciaImyshestvaFirm:
-                case ManagerProcedureType.DiskvalifikatsiaFirm:
-                case ManagerProcedureType.ParticularStage:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.AbsentDebtor:
+                case ManagerProcedureType.AbsentDebtorNew:
                     return "Конкурсное производство";
-                case ManagerProcedureType.FinansozoFirm:
-                case ManagerProcedureType.VneshneeUpravlenie:
+                case ManagerProcedureType.ExternalManagement:
+                case ManagerProcedureType.ExternalManagementNew:
                     return "Внешнее управление";
                 default:
                     return string.Empty;

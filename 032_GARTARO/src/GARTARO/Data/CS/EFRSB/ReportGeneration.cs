@@ -148,27 +148,27 @@ public class ReportGeneration
         // through with no case, and the page then has only the heading.
         switch (reportModel.Procedure.ProcedureType)
         {
-            case ManagerProcedureType.BFLNR:
-            case ManagerProcedureType.BNR:
+            case ManagerProcedureType.Observation:
+            case ManagerProcedureType.ObservationNew:
             {
                 sb.AppendLine(LegalEntityReport(reportModel));
                 break;
             }
-            case ManagerProcedureType.BFAC:
-            case ManagerProcedureType.BAC:
-            case ManagerProcedureType.BM:
-            case ManagerProcedureType.BFM:
+            case ManagerProcedureType.CompetitiveProceedings:
+            case ManagerProcedureType.CompetitiveProceedingsNew:
+            case ManagerProcedureType.AbsentDebtor:
+            case ManagerProcedureType.AbsentDebtorNew:
             {
                 sb.AppendLine(ArbitrManagerReport(reportModel));
                 break;
             }
-            case ManagerProcedureType.PTNIG:
-            case ManagerProcedureType.FZLRBSLSR:
+            case ManagerProcedureType.PropertyRealization:
+            case ManagerProcedureType.DeceasedDebtor:
             {
                 sb.AppendLine(PersonalArbitrManagerReport(reportModel));
                 break;
             }
-            case ManagerProcedureType.BFDM:
+            case ManagerProcedureType.DebtRestructuring:
                 sb.AppendLine(BaseMethodReport(reportModel));
                 break;
         }
@@ -454,7 +454,7 @@ public class ReportGeneration
         sb.AppendLine("<td><b>Место жительства </b></td>");
         // For FZLRBSLSR procedures with a deregistered debtor, the residence cell is left blank
         // instead of showing the stored address.
-        if (reportModel.Procedure.ProcedureType == ManagerProcedureType.FZLRBSLSR &&
+        if (reportModel.Procedure.ProcedureType == ManagerProcedureType.DeceasedDebtor &&
             reportModel.PhysicalDebtor.Deregistred)
         {
             sb.AppendLine("<td></td>");
@@ -607,19 +607,19 @@ public class ReportGeneration
         sb.AppendLine("<tr>");
         switch (procedure.ProcedureType)
         {
-            case ManagerProcedureType.BFLNR:
-            case ManagerProcedureType.BNR:
+            case ManagerProcedureType.Observation:
+            case ManagerProcedureType.ObservationNew:
                 sb.AppendLine("<td><b>Сообщение о введении наблюдения</b></td>");
                 break;
-            case ManagerProcedureType.BFAC:
-            case ManagerProcedureType.BAC:
+            case ManagerProcedureType.CompetitiveProceedings:
+            case ManagerProcedureType.CompetitiveProceedingsNew:
                 sb.AppendLine("<td><b>Сообщение о введении конкурсного производства</b></td>");
                 break;
-            case ManagerProcedureType.FZLRBSLSR:
-            case ManagerProcedureType.PTNIG:
+            case ManagerProcedureType.DeceasedDebtor:
+            case ManagerProcedureType.PropertyRealization:
                 sb.AppendLine("<td><b>Сообщение о введении реализации имущества</b></td>");
                 break;
-            case ManagerProcedureType.BFDM:
+            case ManagerProcedureType.DebtRestructuring:
                 sb.AppendLine("<td><b>Сообщение о введении реструктуризации долгов гражданина</b></td>");
                 break;
             default:
@@ -1012,7 +1012,7 @@ public class ReportGeneration
         sb.AppendLine("</tr>");
 
         sb.AppendLine("</table>");
-        if (procedure.ProcedureType == ManagerProcedureType.BFDM)
+        if (procedure.ProcedureType == ManagerProcedureType.DebtRestructuring)
         {
             sb.AppendLine("*Сумма стоимости всего имущества, в том числе исключенного из конкурсной массы.<br/>");
             sb.AppendLine("Для имущества должника, внесенного в раздел Имущество гражданина, учитывается стоимость, определенная финансовым управляющим, если данное поле не заполнено, то стоимость приобретения. <br/>");
@@ -1122,7 +1122,7 @@ public class ReportGeneration
                 sb.AppendLine("<br/>");
 
                 // The footnote names a different source section for the BFLNR/BNR procedure types.
-                if (procedure.ProcedureType == ManagerProcedureType.BFLNR || procedure.ProcedureType == ManagerProcedureType.BNR)
+                if (procedure.ProcedureType == ManagerProcedureType.Observation || procedure.ProcedureType == ManagerProcedureType.ObservationNew)
                     sb.AppendLine("**Сумма балансовой стоимости всего имущества, включенного и исключенного из конкурсной массы, отраженного в разделе Конкурсная масса");
                 else
                     sb.AppendLine("** Сумма балансовой стоимости всего имущества, включенного и исключенного из конкурсной массы, отраженного в разделе «Сведения о сформированной конкурсной массе, в том числе о ходе и об итогах описи имущества должника, о ходе и результатах оценки имущества должника» в Отчете конкурсного управляющего");
@@ -2506,7 +2506,7 @@ public class ReportGeneration
         sb.AppendLine("<div>");
         // PTNIG and FZLRBSLSR get the property-sale heading. Every other type gets the
         // debt-restructuring heading.
-        if (procedure.ProcedureType == ManagerProcedureType.PTNIG || procedure.ProcedureType == ManagerProcedureType.FZLRBSLSR)
+        if (procedure.ProcedureType == ManagerProcedureType.PropertyRealization || procedure.ProcedureType == ManagerProcedureType.DeceasedDebtor)
         {
             sb.AppendLine("<b>СУДЕБНЫЙ АКТ ПО РЕЗУЛЬТАТАМ ПРОЦЕДУРЫ РЕАЛИЗАЦИИ ИМУЩЕСТВА ГРАЖДАНИНА</b>");
         }

@@ -288,7 +288,7 @@ namespace GARTARO.Data.CS.ProcedureRegister
 
                 // This procedure type always marks the debtor as deceased, which also skips saving
                 // personal contacts below.
-                if (procedureInfo.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.REPORTER_ON_TRADE))
+                if (procedureInfo.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
                 {
                     debtorInfo.Deceased = true;
                 }

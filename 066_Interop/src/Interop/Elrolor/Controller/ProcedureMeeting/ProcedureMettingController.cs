@@ -59,23 +59,23 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                                 // name.
                                 switch (DBCommon.GetProcedureType(procedureId))
                                 {
-                                    case ManagerProcedureType.PB_1:
-                                    case ManagerProcedureType.PB_2:
-                                    case ManagerProcedureType.NBW_1:
-                                    case ManagerProcedureType.NBW_2:
+                                    case ManagerProcedureType.CompetitiveProceedingsNew:
+                                    case ManagerProcedureType.AbsentDebtorNew:
+                                    case ManagerProcedureType.CompetitiveProceedings:
+                                    case ManagerProcedureType.AbsentDebtor:
                                         ar_type = "конкурсный управляющий";
                                         break;
-                                    case ManagerProcedureType.RN_1:
-                                    case ManagerProcedureType.SRC_1:
+                                    case ManagerProcedureType.ObservationNew:
+                                    case ManagerProcedureType.Observation:
                                         ar_type = "временный управляющий";
                                         break;
-                                    case ManagerProcedureType.RN_2:
-                                    case ManagerProcedureType.SRC_2:
+                                    case ManagerProcedureType.ExternalManagementNew:
+                                    case ManagerProcedureType.ExternalManagement:
                                         ar_type = "внешний управляющий";
                                         break;
-                                    case ManagerProcedureType.PD:
-                                    case ManagerProcedureType.PD_3:
-                                    case ManagerProcedureType.PD_5:
+                                    case ManagerProcedureType.DebtRestructuring:
+                                    case ManagerProcedureType.PropertyRealization:
+                                    case ManagerProcedureType.DeceasedDebtor:
                                         ar_type = "финансовый управляющий";
                                         break;
                                 }
@@ -823,12 +823,12 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
             // For citizen procedures the debtor is described with birth data, SNILS, INN and
             // residence instead of OGRN. The name case follows the procedure: nominative for PD_3
             // and PD_5, genitive for PD.
-            if (manProcType == ManagerProcedureType.PD || manProcType == ManagerProcedureType.PD_3 || manProcType == ManagerProcedureType.PD_5)
+            if (manProcType == ManagerProcedureType.DebtRestructuring || manProcType == ManagerProcedureType.PropertyRealization || manProcType == ManagerProcedureType.DeceasedDebtor)
             {
-                if (manProcType == ManagerProcedureType.PD_3 || manProcType == ManagerProcedureType.PD_5)
+                if (manProcType == ManagerProcedureType.PropertyRealization || manProcType == ManagerProcedureType.DeceasedDebtor)
                     deptorName = deptorNameNom;
 
-                if (manProcType.Equals(ManagerProcedureType.PD))
+                if (manProcType.Equals(ManagerProcedureType.DebtRestructuring))
                     deptorName = deptorNameGen;
 
                 if (deptorName == string.Empty)
@@ -854,7 +854,7 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
                     }
                 }
                 // The death date is included only for the PD_5 procedure.
-                string deathDateStr = (manProcType == ManagerProcedureType.PD_5) 
+                string deathDateStr = (manProcType == ManagerProcedureType.DeceasedDebtor) 
                     ? ", дата смерти: " + OBVEVO.Data.BO.ManagerProcedureBO.CheckDBNull(deptor, "date_death", "____________")
                     : string.Empty;
 
@@ -887,32 +887,32 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
 
             switch (manProcType)
             {
-                case ManagerProcedureType.RN_2:
-                case ManagerProcedureType.SRC_2:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     assemblyFoundation = "введена процедура внешнего управления. ";
                     beforeDeptorPhrase = " в отношении ";
                     break;
-                case ManagerProcedureType.RN_1:
-                case ManagerProcedureType.SRC_1:
+                case ManagerProcedureType.ObservationNew:
+                case ManagerProcedureType.Observation:
                     assemblyFoundation = "введена процедура наблюдения. ";
                     beforeDeptorPhrase = " в отношении ";
                     break;
-                case ManagerProcedureType.PD:
+                case ManagerProcedureType.DebtRestructuring:
                     assemblyFoundation = "введена процедура реструктуризации долгов. ";
                     beforeDeptorPhrase = " в отношении ";
                     break;
-                case ManagerProcedureType.PD_3:
+                case ManagerProcedureType.PropertyRealization:
                     // Here the debtor's sex selects the feminine or masculine past participle.
                     // False means feminine, as for the manager above.
                     assemblyFoundation = deptor.sex == false
                         ? "признана несостоятельной (банкротом) и введена процедура реализации имущества гражданина. "
                         : "признан несостоятельным (банкротом) и введена процедура реализации имущества гражданина. ";
                     break;
-                case ManagerProcedureType.PD_5:
+                case ManagerProcedureType.DeceasedDebtor:
                     assemblyFoundation = ManagerProcedureBO.GetDeceasedFoundation(managerProc, deptor) + " ";
                     break;
-                case ManagerProcedureType.PB_2:
-                case ManagerProcedureType.NBW_2:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.AbsentDebtor:
                     assemblyFoundation = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. ";
                     break;
                 default:
@@ -1130,7 +1130,7 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
             string nameText = string.Empty;
             // Only the PD and PD_3 procedures use the declined personal name. Other procedures
             // decline the stored name as a legal entity.
-            if(manProcType.Equals(ManagerProcedureType.PD) || manProcType.Equals(ManagerProcedureType.PD_3))
+            if(manProcType.Equals(ManagerProcedureType.DebtRestructuring) || manProcType.Equals(ManagerProcedureType.PropertyRealization))
             {
                 var nameDeclension = DebtorDeclension.GetNameDeclension(deptor);
                 nameText = TextExtensions.FormatByCase(nameDeclension, OBVEVO.Domain.Declension.Padezh.Родительный);
@@ -1169,7 +1169,7 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
 
             string nameText = string.Empty;
             var manProcType = ManagerTitleController.GetProcedureType(managerProc);
-            if (manProcType.Equals(ManagerProcedureType.PD) || manProcType.Equals(ManagerProcedureType.PD_3))
+            if (manProcType.Equals(ManagerProcedureType.DebtRestructuring) || manProcType.Equals(ManagerProcedureType.PropertyRealization))
             {
                 var nameDeclension = DebtorDeclension.GetNameDeclension(deptor);
                 nameText = TextExtensions.FormatByCase(nameDeclension, OBVEVO.Domain.Declension.Padezh.Родительный);
@@ -1255,13 +1255,13 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
 
             // Unlike the creditors' result, only PD and PD_3 get the individual debtor block here.
             // PD_5 debtors use the legal-entity form, with OGRN.
-            if (manProcType.Equals(ManagerProcedureType.PD) || manProcType.Equals(ManagerProcedureType.PD_3))
+            if (manProcType.Equals(ManagerProcedureType.DebtRestructuring) || manProcType.Equals(ManagerProcedureType.PropertyRealization))
             {
-                if (manProcType.Equals(ManagerProcedureType.PD_3))
+                if (manProcType.Equals(ManagerProcedureType.PropertyRealization))
                 {
                     deptorName = deptorNameNom;
                 }
-                if (manProcType.Equals(ManagerProcedureType.PD))
+                if (manProcType.Equals(ManagerProcedureType.DebtRestructuring))
                 {
                     deptorName = deptorNameGen;
                 }
@@ -1302,30 +1302,30 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
 
             switch (manProcType)
             {
-                case ManagerProcedureType.RN_2:
-                case ManagerProcedureType.SRC_2:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     assemblyFoundation = "введена процедура внешнего управления. ";
                     beforeDeptorPhrase = " в отношении ";
                     break;
-                case ManagerProcedureType.RN_1:
-                case ManagerProcedureType.SRC_1:
+                case ManagerProcedureType.ObservationNew:
+                case ManagerProcedureType.Observation:
                     assemblyFoundation = "введена процедура наблюдения. ";
                     beforeDeptorPhrase = " в отношении ";
                     break;
-                case ManagerProcedureType.PD:
+                case ManagerProcedureType.DebtRestructuring:
                     assemblyFoundation = "введена процедура реструктуризации долгов. ";
                     beforeDeptorPhrase = " в отношении ";
                     break;
-                case ManagerProcedureType.PD_3:
+                case ManagerProcedureType.PropertyRealization:
                     assemblyFoundation = deptor.sex == false
                         ? "признана несостоятельной (банкротом) и введена процедура реализации имущества гражданина. "
                         : "признан несостоятельным (банкротом) и введена процедура реализации имущества гражданина. ";
                     break;
-                case ManagerProcedureType.PD_5:
+                case ManagerProcedureType.DeceasedDebtor:
                     assemblyFoundation = ManagerProcedureBO.GetDeceasedFoundation(managerProc, deptor) + " ";
                     break;
-                case ManagerProcedureType.PB_2:
-                case ManagerProcedureType.NBW_2:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.AbsentDebtor:
                     assemblyFoundation = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. ";
                     break;
                 default:
@@ -1347,7 +1347,7 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
 
             // PD, PD_3 and PD_5 all switch to the genitive personal name for the result sentence.
             // This overrides the nominative chosen above for PD_3.
-            if (manProcType.Equals(ManagerProcedureType.PD_3) || manProcType.Equals(ManagerProcedureType.PD) || manProcType.Equals(ManagerProcedureType.PD_5))
+            if (manProcType.Equals(ManagerProcedureType.PropertyRealization) || manProcType.Equals(ManagerProcedureType.DebtRestructuring) || manProcType.Equals(ManagerProcedureType.DeceasedDebtor))
             {
                 deptorName = deptorNameGen;
             }
@@ -1449,12 +1449,12 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
             managerFoundation.AppendFormat("{0} утвержден{1} ", title2, manager.sex ? string.Empty : "а");
             switch (manProcType)
             {
-                case ManagerProcedureType.RN_2:
-                case ManagerProcedureType.SRC_2:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     assemblyFoundation = "введена процедура внешнего управления. ";
                     beforeDeptorPhrase = " в отношении ";
                     break;
-                case ManagerProcedureType.PB_2:
+                case ManagerProcedureType.AbsentDebtorNew:
                     assemblyFoundation = "признано несостоятельным (банкротом) по упрощенной процедуре отсутствующего должника, открыто конкурсное производство. ";
                     break;
                 default:
@@ -1509,7 +1509,7 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
             var manProcType = ManagerTitleController.GetProcedureType(managerProc);
 
             string nameText = string.Empty;
-            if (manProcType.Equals(ManagerProcedureType.PD) || manProcType.Equals(ManagerProcedureType.PD_3))
+            if (manProcType.Equals(ManagerProcedureType.DebtRestructuring) || manProcType.Equals(ManagerProcedureType.PropertyRealization))
             {
                 var nameDeclension = DebtorDeclension.GetNameDeclension(deptor);
                 nameText = TextExtensions.FormatByCase(nameDeclension, OBVEVO.Domain.Declension.Padezh.Родительный);

@@ -117,7 +117,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     {
                         // In this loop the period suffix depends on isLast. isLast also requires
                         // the procedure to be of a Fiz type.
-                        AddCurrentClaims(manProcRow, part, ref sum, ref sumPaid, ref notOutComeSumClaims, "Вознаграждение временного управляющего", (groupTime.Count == i && (DBCommon.CheckProcedureType(procedureId, DBCommon.ManagerProcedureType.FizProcedure) || DBCommon.CheckProcedureType(procedureId, DBCommon.ManagerProcedureType.FizProcedureRealisation))),dateReport);
+                        AddCurrentClaims(manProcRow, part, ref sum, ref sumPaid, ref notOutComeSumClaims, "Вознаграждение временного управляющего", (groupTime.Count == i && (DBCommon.CheckProcedureType(procedureId, DBCommon.ManagerProcedureType.ObservationNew) || DBCommon.CheckProcedureType(procedureId, DBCommon.ManagerProcedureType.Observation))),dateReport);
                         ++i;
                     }
 
@@ -312,7 +312,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 string procedure = string.Empty;
 
                 // For FizProcedureRealisationOnMainDebt the procedure column stays empty.
-                if (!DBCommon.CheckProcedureType(procedureId, DBCommon.ManagerProcedureType.FizProcedureRealisationOnMainDebt))
+                if (!DBCommon.CheckProcedureType(procedureId, DBCommon.ManagerProcedureType.DebtRestructuring))
                 {
                     procedure = GetProcedureName(manProcRow, row, procedureId);
                 }

@@ -190,13 +190,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             // the text is empty.
             switch (DBCommon.GetProcedureType(manProcRow.procedure_id))
             {
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводство:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
                     actionCode = Util.ConvertLongToGuid(1146);
                     break;
-                case DBCommon.ManagerProcedureType.ПредварительноеНаблюдение:
+                case DBCommon.ManagerProcedureType.ObservationNew:
                     actionCode = Util.ConvertLongToGuid(1162);
                     break;
-                case DBCommon.ManagerProcedureType.ИзвещениеОБанкротстве:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
                     actionCode = Util.ConvertLongToGuid(1342);
                     break;
             }
@@ -239,13 +239,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             switch (dataBuffer.ManagerProcedureType)
             {
-                case DBCommon.ManagerProcedureType.КонкурсноеПроизводство:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
                     actionCode = Util.ConvertLongToGuid(1146);
                     break;
-                case DBCommon.ManagerProcedureType.ПредварительноеНаблюдение:
+                case DBCommon.ManagerProcedureType.ObservationNew:
                     actionCode = Util.ConvertLongToGuid(1162);
                     break;
-                case DBCommon.ManagerProcedureType.ИзвещениеОБанкротстве:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
                     actionCode = Util.ConvertLongToGuid(1342);
                     break;
                 default:
@@ -326,7 +326,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             // Planned close is the publication date plus 1 month for observation, plus 3 months
             // for a builder debtor, and plus 2 months otherwise. For example, a publication on 15
             // March gives 15 April, 15 June or 15 May.
-            if (dataBuffer.ManagerProcedureRow.procedure_id == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Наблюдение))
+            if (dataBuffer.ManagerProcedureRow.procedure_id == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation))
             {
                 return dataBuffer.ManagerProcedureRow.publication_date.AddMonths(1);
             }

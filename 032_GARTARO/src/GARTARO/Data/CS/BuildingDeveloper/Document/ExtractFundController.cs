@@ -175,21 +175,21 @@ namespace GARTARO.Data.CS.BuildingDeveloper.Document
             // Building and non-building variants of a procedure map to the same manager title.
             switch (procedureType)
             {
-                case DBCommon.ManagerProcedureType.Temporary:
-                case DBCommon.ManagerProcedureType.TemporaryBuilding:
+                case DBCommon.ManagerProcedureType.Observation:
+                case DBCommon.ManagerProcedureType.ObservationNew:
                     return "Временный";
 
-                case DBCommon.ManagerProcedureType.Bankruptcy:
-                case DBCommon.ManagerProcedureType.BankruptcyBuilding:
-                case DBCommon.ManagerProcedureType.BankruptcyBigScale:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedings:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
                     return "Конкурсный";
 
-                case DBCommon.ManagerProcedureType.External:
-                case DBCommon.ManagerProcedureType.ExternalBuilding:
+                case DBCommon.ManagerProcedureType.ExternalManagement:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
                     return "Внешний";
 
-                case DBCommon.ManagerProcedureType.Financial:
-                case DBCommon.ManagerProcedureType.FinancialExternal:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
                     return "Финансовый";
 
                 // Any unlisted procedure type is labelled as the bankruptcy manager.

@@ -114,14 +114,14 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             // The procedure counts as bankruptcy-related if its own type or its parent's type is
             // in the list. The parent check accepts two more types (Sequestr, FinanceRow) than the
             // own-type check.
-            m_isBankrupt = m_procedureTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankrupt)) ||
-                           m_procedureTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observaition)) ||
-                           m_procedureTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.StoreAndSell)) ||
-                           parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankrupt)) ||
-                           parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observaition)) ||
-                           parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.StoreAndSell)) ||
-                           parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Sequestr)) ||
-                           parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinanceRow));
+            m_isBankrupt = m_procedureTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) ||
+                           m_procedureTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) ||
+                           m_procedureTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) ||
+                           parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) ||
+                           parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) ||
+                           parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) ||
+                           parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)) ||
+                           parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor));
             // Reads the first row of the procedure dataset without a count check, so the procedure
             // must exist.
             DeptorDS dsDeptor = DeptorBO.GetById(dsManagerProcedure.ManagerProcedure[0].deptor_id);

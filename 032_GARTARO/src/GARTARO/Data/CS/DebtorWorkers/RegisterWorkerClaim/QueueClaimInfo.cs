@@ -2,7 +2,7 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using GARTARO.Data.CS.Repayment;
 using GARTARO.Domain.Entities;
-using ManagerProcedureType = OBVEVO.Common.ManagerProcedureType;
+using ManagerProcedureType = OBVEVO.Data.DBCommon.ManagerProcedureType;
 
 namespace GARTARO.Data.CS.DebtorWorkers.RegisterWorkerClaim
 {
@@ -31,14 +31,13 @@ namespace GARTARO.Data.CS.DebtorWorkers.RegisterWorkerClaim
         {
             switch (procedureType)
             {
-                case ManagerProcedureType.Bankruptcy:
-                case ManagerProcedureType.FinancialRecovery:
-                case ManagerProcedureType.AdministrativeManagement:
-                case ManagerProcedureType.ExtrajudicialBankruptcy:
-                case ManagerProcedureType.ExternalManagement:
-                case ManagerProcedureType.ExtrajudicialInsolvencyOfCreditOrgs:
-                case ManagerProcedureType.PayAbilityOrg:
-                case ManagerProcedureType.RateWaiver:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.ObservationNew:
+                case ManagerProcedureType.DebtRestructuring:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     // Current claims use codes 11 to 15, all with Part 0.
                     if (isCurrentRegistry)
                         return new[]
@@ -83,12 +82,12 @@ namespace GARTARO.Data.CS.DebtorWorkers.RegisterWorkerClaim
                         new QueueClaimInfo {Name = "третьей очереди (мораторные проценты)", Queue = 3, Part = 3},
                         new QueueClaimInfo {Name = "третьей очереди (штрафные санкции)", Queue = 3, Part = 4}
                     };
-                // Credit-organisation procedures have four current-claim queues and no building
+                // Procedures of the earlier law have four current-claim queues and no building
                 // variant.
-                case ManagerProcedureType.FinancialRecoveryServiceOfCreditOrgs:
-                case ManagerProcedureType.BankruptcyOfCreditOrgs:
-                case ManagerProcedureType.AdministrativeManagementOfCreditOrgs:
-                case ManagerProcedureType.ExternalManagementOfCreditOrgs:
+                case ManagerProcedureType.AbsentDebtor:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.Observation:
+                case ManagerProcedureType.ExternalManagement:
                     if (isCurrentRegistry)
                         return new[]
                         {

@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Forms;
 using GARTARO.Domain.Entities;
-using ManagerProcedureType = OBVEVO.Common.ManagerProcedureType;
+using ManagerProcedureType = OBVEVO.Data.DBCommon.ManagerProcedureType;
 
 namespace GARTARO.Data.CS.DebtorWorkers.RegisterWorkerClaim
 {

@@ -1,7 +1,7 @@
 using System.ComponentModel;
 using System.Runtime.CompilerServices;
 
-using ManagerProcedureType = OBVEVO.Common.ManagerProcedureType;
+using ManagerProcedureType = OBVEVO.Data.DBCommon.ManagerProcedureType;
 
 namespace GARTARO.Data.CS.DebtorWorkers.RegisterWorkerClaim
 {

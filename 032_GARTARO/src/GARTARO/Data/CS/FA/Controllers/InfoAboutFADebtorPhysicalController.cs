@@ -38,7 +38,7 @@ namespace GARTARO.Data.CS.FA.Controllers
             return new FormInfoAboutFADebtorPhysical.FormInfoAboutFADebtorPhysicalSetting()
             {
                 // Если типом процедуры является РО или УД - то форма редактирования будет отличатся
-                IsRIOrUD = procedureId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ReStructuring) || procedureId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Judicial),
+                IsRIOrUD = procedureId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) || procedureId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor),
             };
         }
 

@@ -32,7 +32,7 @@ namespace GARTARO.Data.CS.FA.Controllers
         {
             var result = new GARTARO.Data.CS.FA.Forms.FormInfoAboutTheFACondition.FormInfoAboutTheFAConditionSetting();
 
-            if (procedureId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankruptcy))
+            if (procedureId == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring))
             {
                 result.IsRD = true;
                 result.IsFullForm = Settings.Instance.ATypicalManagerReportFormRD;

@@ -24,12 +24,12 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.Controllers
             {
                 // Only these six procedure types allow linking pledged property to claims; every
                 // other type, including any added later, falls to false.
-                case DBCommon.ManagerProcedureType.RSTO:
-                case DBCommon.ManagerProcedureType.FinancialRecovery:
-                case DBCommon.ManagerProcedureType.ExternalManagement:
-                case DBCommon.ManagerProcedureType.Bankrupt:
-                case DBCommon.ManagerProcedureType.ProtectionBankrupt:
-                case DBCommon.ManagerProcedureType.Bankrupt_KDL:
+                case DBCommon.ManagerProcedureType.DebtRestructuring:
+                case DBCommon.ManagerProcedureType.AbsentDebtorNew:
+                case DBCommon.ManagerProcedureType.ExternalManagementNew:
+                case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
+                case DBCommon.ManagerProcedureType.PropertyRealization:
+                case DBCommon.ManagerProcedureType.DeceasedDebtor:
                     return true;
 
                 default:

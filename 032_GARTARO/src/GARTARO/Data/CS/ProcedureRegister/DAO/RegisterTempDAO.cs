@@ -749,7 +749,7 @@ namespace GARTARO.Data.CS.ProcedureRegister.DAO
 
                     // Only for this procedure type does appointFoundation copy the begin
                     // foundation. Every other type stores Undefined.
-                    if (man.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Наблюдение))
+                    if (man.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
                         command.Parameters.Add(CreateParameter(command, "@appointFoundation", DbType.Int16, man.BeginFoundationType));
                     else
                         command.Parameters.Add(CreateParameter(command, "@appointFoundation", DbType.Int16, DBCommon.DocumentOnInproductionProcedure.Undefined));

@@ -133,7 +133,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 {
                     // The period suffix is requested only for temporary-manager fees, and only in
                     // ВП or РС procedures.
-                    FillSenirorDebtsList(manProcRow, group, ref claimsSum, ref paidSum, resultRows, "Вознаграждение временного управляющего", creditorClaimRowsGroups.Count == aCounter && (DBCommon.CheckProcedureType(manProcId, DBCommon.ManagerProcedureType.ВП) || DBCommon.CheckProcedureType(manProcId, DBCommon.ManagerProcedureType.РС)), dateReport);
+                    FillSenirorDebtsList(manProcRow, group, ref claimsSum, ref paidSum, resultRows, "Вознаграждение временного управляющего", creditorClaimRowsGroups.Count == aCounter && (DBCommon.CheckProcedureType(manProcId, DBCommon.ManagerProcedureType.ObservationNew) || DBCommon.CheckProcedureType(manProcId, DBCommon.ManagerProcedureType.Observation)), dateReport);
                     aCounter++;
                 }
 
@@ -418,7 +418,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 }
                 string source = string.Empty;
                 // Rows in a ДБ procedure carry no procedure name.
-                if (!DBCommon.CheckProcedureType(procId, DBCommon.ManagerProcedureType.ДБ))
+                if (!DBCommon.CheckProcedureType(procId, DBCommon.ManagerProcedureType.DebtRestructuring))
                 {
                     source = GetSource(manProcRow, claimRow, procId);
                 }
