@@ -100,7 +100,7 @@ Public Class DepositInfoService
       ' There are two document classes. The first is used for a procedure whose type is the
       ' unconfirmed one, and the second for every other type.
       Dim newClasDocumentNeedToFill = New Guid("{0000297A-0000-0000-0000-000000000000}")
-      Dim deftypeAUFinansForNotConfirmedProcedure As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.НеПодтверждено)
+      Dim deftypeAUFinansForNotConfirmedProcedure As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
       If Not procedureId.Equals(deftypeAUFinansForNotConfirmedProcedure) Then
          newClasDocumentNeedToFill = New Guid("{00002931-0000-0000-0000-000000000000}")
       End If

@@ -94,18 +94,18 @@ Public Class AccountGroupPropsForm
         Dim param As String = String.Empty
         ' Procedure types not listed send an empty label.
         Select Case PMT
-            Case ManagerProcedureType.Seed, ManagerProcedureType.ProcessFL
+            Case ManagerProcedureType.Observation, ManagerProcedureType.ObservationNew
                 param = "Н"
-            Case ManagerProcedureType.SamoRealization, ManagerProcedureType.ProcessEntityProvodstvo
+            Case ManagerProcedureType.CompetitiveProceedings, ManagerProcedureType.CompetitiveProceedingsNew
                 param = "КП"
 
-            Case ManagerProcedureType.VnVA, ManagerProcedureType.ProcessEFRSB
+            Case ManagerProcedureType.ExternalManagement, ManagerProcedureType.ExternalManagementNew
                 param = "ВУ"
-            Case ManagerProcedureType.ProcessOD, ManagerProcedureType.ProcessEntityOD
+            Case ManagerProcedureType.AbsentDebtor, ManagerProcedureType.AbsentDebtorNew
                 param = "ОД"
-            Case ManagerProcedureType.RD
+            Case ManagerProcedureType.DebtRestructuring
                 param = "РД"
-            Case ManagerProcedureType.RI
+            Case ManagerProcedureType.PropertyRealization
                 param = "РИ"
         End Select
 

@@ -64,7 +64,7 @@ Partial Public Class AccountTransactionForm
 
                 Dim ParentId As Guid
                 ParentId = ManagerProcedureBO.DefineParentId(GetManProcRow.procedure_id)
-                If ParentId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ConcursProduction) OrElse ParentId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.RealizationOfProperty) OrElse ParentId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.RestructuringOfDebts) Then
+                If ParentId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) OrElse ParentId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse ParentId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
 
                     ttHelp.SetToolTip(pbConfirmedHelp, "Неподтвержденные записи доходов не учитываются " + vbCrLf + "в отчете АУ и в отчете об использовании денежных средств")
 

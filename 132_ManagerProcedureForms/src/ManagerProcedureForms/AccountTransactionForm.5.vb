@@ -358,7 +358,7 @@ Namespace ManagerProcedureForms
                         ' Only one section is sent, checked in this order: hidden claim, required
                         ' claim, cancel mode, prefilled basing, otherwise AL.
                         If _isClaimHidden Then
-                            If Not GetManProcRow Is Nothing AndAlso DBCommon.GetProcedureType(GetManProcRow.procedure_id, _dbTransaction) = DBCommon.ManagerProcedureType.Реализация Then
+                            If Not GetManProcRow Is Nothing AndAlso DBCommon.GetProcedureType(GetManProcRow.procedure_id, _dbTransaction) = DBCommon.ManagerProcedureType.PropertyRealization Then
                                 controller.DoSendStatisticToDatamart(DMStatisticSections.AH, _dbTransaction)
                             End If
                         ElseIf _isClaimRequired Then

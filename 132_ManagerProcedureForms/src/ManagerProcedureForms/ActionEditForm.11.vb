@@ -339,8 +339,8 @@ Namespace ManagerProcedureForms
 
     Private Sub OnGenerateClick(sender As Object, e As EventArgs) Handles btnOpen.Click
       Dim entryForm As FormEntryData
-      If _procedureId2.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.RestructuringOfDebts)) OrElse
-        _procedureId2.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.SaleOfProperty)) Then
+      If _procedureId2.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) OrElse
+        _procedureId2.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
         ' Asks for the session date only when linked documents exist and the procedure has none
         ' yet. Cancel or an empty date leaves the procedure untouched and generation continues.
         If _hasLinkedDocs AndAlso ProcedureCache.ManagerProcedure(0).Isnext_session_dateNull() Then

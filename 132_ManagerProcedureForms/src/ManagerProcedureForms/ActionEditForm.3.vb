@@ -322,7 +322,7 @@ Partial Public Class ActionEditForm
                                             ' Without a parent procedure, the procedure itself is
                                             ' compared.
                                             If proc_id.Equals(Guid.Empty) Then proc_id = _procedureId2
-                                            If proc_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeptorBankruptEnd)) Then
+                                            If proc_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
                                                 ' AndAlso binds tighter than OrElse. So the
                                                 ' participant votes when it has no claim, no secured
                                                 ' claim and VoteNotAllClaims is off, or whenever
@@ -364,7 +364,7 @@ Partial Public Class ActionEditForm
                                         Else
                                             Dim proc_id As Guid = ManagerProcedureBO.DefineParentId(_procedureId2)
                                             If proc_id.Equals(Guid.Empty) Then proc_id = _procedureId2
-                                            If proc_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeptorBankruptEnd)) Then
+                                            If proc_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
                                                 ' Same rule as for persons: (no claim, no secured
                                                 ' claim and not VoteNotAllClaims) OrElse CanVote.
                                                 row.Item(5) = acp.ClaimSum = 0 AndAlso acp.ClaimPawnSum = 0 AndAlso Not acp.VoteNotAllClaims OrElse acp.CanVote

@@ -276,7 +276,7 @@ Namespace ManagerProcedureForms
                                     requestSentByLegalEntity = True
                                 End If
                             Else
-                                If managerProcedure.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Share) Then
+                                If managerProcedure.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
                                     cameToShare = True
                                 End If
                             End If

@@ -83,8 +83,8 @@ Partial Public Class AssemblyController
                 ' check below skips opening the document form.
                 Select Case procedureOrigId
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Reconstruction),
-                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.Restructing)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation),
+                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
 
                         If assemblyAdapter.IsAbsentee Then
                             docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.ReconstructionAndRestructing)
@@ -93,8 +93,8 @@ Partial Public Class AssemblyController
                         End If
 
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcySimple),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyAbridged)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
 
                         If assemblyAdapter.IsAbsentee Then
                             docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.Bankruptcy)
@@ -103,8 +103,8 @@ Partial Public Class AssemblyController
                         End If
 
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRehabilitation),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRehabilitationNew)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
 
                         If assemblyAdapter.IsAbsentee Then
                             docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.FinancialRecovery)
@@ -121,7 +121,7 @@ Partial Public Class AssemblyController
                             docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.ExternalManagement)
                         End If
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AmicableAgreement)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                         If assemblyAdapter.IsAbsentee Then
                             docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.AmicableAgreement)
                         Else
@@ -151,29 +151,29 @@ Partial Public Class AssemblyController
 
             Else
                 Select Case procedureOrigId
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Reconstruction),
-                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.Restructing)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation),
+                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
                         docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.ReconstructionAndRestructing)
 
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcySimple),
-                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyAbridged)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings),
+                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                         docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.Bankruptcy)
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRehabilitation),
-                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRehabilitationNew)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor),
+                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
                         docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.FinancialRecovery)
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement),
                          DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                         docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.ExternalManagement)
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AmicableAgreement)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                         docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.AmicableAgreement)
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                         docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.RestructuringIndividuals)
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ReorganizationOfLegalEntities)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                         docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.RestructuringIndividuals)
                 End Select
 

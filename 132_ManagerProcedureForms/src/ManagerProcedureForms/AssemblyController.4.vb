@@ -283,10 +283,10 @@ Namespace ManagerProcedureForms
                     Dim row = managerProcData.ManagerProcedure(0)
 
                     Dim allProcs As Guid() = New Guid() {
-                                DBCommon.GetGuid(DBCommon.ManagerProcedureType.ConsumerSociety),
-                                DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditOrg),
-                                DBCommon.GetGuid(DBCommon.ManagerProcedureType.NonStateSociety),
-                                DBCommon.GetGuid(DBCommon.ManagerProcedureType.SZK)}
+                                DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew),
+                                DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew),
+                                DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew),
+                                DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)}
 
                     ' This sends the RSKS statistic only when the procedure is one of the four
                     ' types in allProcs.

@@ -460,9 +460,9 @@ Partial Public Class AssemblyController
             Exit Sub
         End If
 
-        Dim arbitresProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнициированиеПроцедурыБанкротства)
-        Dim repairProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВведениеПроцедурыРеструктуризацииДолгов)
-        Dim realizeProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВведениеПроцедурыРеализацииИмуществаГражданина)
+        Dim arbitresProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim repairProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
+        Dim realizeProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim questions As Question() = meeting.Questions.MainQuestions
 
@@ -481,9 +481,9 @@ Partial Public Class AssemblyController
 
     Private Function IsManagerReportProcedure(procedureType As System.Guid) As Boolean
         If AssemblyType <> AssemblyType.BankruptAssembly Then Return False
-        Dim arbitresProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнициированиеПроцедурыБанкротства)
-        Dim repairProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВведениеПроцедурыРеструктуризацииДолгов)
-        Dim realizeProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВведениеПроцедурыРеализацииИмуществаГражданина)
+        Dim arbitresProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim repairProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
+        Dim realizeProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim procIds = New Guid() {arbitresProcedureId, repairProcedureId, realizeProcedureId}
         Return procIds.Contains(procedureType)
@@ -539,9 +539,9 @@ Partial Public Class AssemblyController
             Exit Sub
         End If
 
-        Dim arbitresProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнициированиеПроцедурыБанкротства)
-        Dim repairProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВведениеПроцедурыРеструктуризацииДолгов)
-        Dim realizeProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВведениеПроцедурыРеализацииИмуществаГражданина)
+        Dim arbitresProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim repairProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
+        Dim realizeProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim isOk As Boolean = False
 

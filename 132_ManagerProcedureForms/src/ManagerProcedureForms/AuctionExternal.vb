@@ -406,7 +406,7 @@ Namespace ManagerProcedureForms
             Else
                 ' For this procedure type and document name an informational message is shown, and
                 ' the file is still generated.
-                If OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(myProcId).ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.MP21_Sale)) AndAlso
+                If OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(myProcId).ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) AndAlso
                     documentName.Equals("Положение о торгах") Then
                     Alert.Info(Nothing, "Документ не предусматривает публикацию сообщения о торгах в газете «Коммерсантъ». При необходимости внесите в раздел 9 Положения соответствующую информацию")
                 End If

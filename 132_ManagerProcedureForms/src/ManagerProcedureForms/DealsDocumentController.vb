@@ -111,7 +111,7 @@ Namespace ManagerProcedureForms
       Try
         ' A claim is not available in the observation procedure: only an info message is shown and
         ' no template is looked up.
-        If (AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураНаблюдение)) Then
+        If (AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) Then
           OBVEVO.Common.Alert.Info(Nothing, "Формирование искового заявления по выбранному основанию недоступно в процедуре наблюдения в соответствии со ст. 66 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ")
           Return
         End If
@@ -205,7 +205,7 @@ Namespace ManagerProcedureForms
       ' For document code 10557 the restructuring procedure uses its own action; _logAction is
       ' kept for the btnOpen analytics handler.
       If (docCode = 10557) Then
-        If AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеструктуризация) Then
+        If AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
           ActionId = ACTION_ID_DeemFICT
         End If
         _logAction = "Заключение о признаках фиктивного/преднамеренного банкротства (с формы)"
@@ -215,11 +215,11 @@ Namespace ManagerProcedureForms
 
 
       ' For procedures other than these three, ObjectId stays Guid.Empty.
-      If (AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеализация)) Then
+      If (AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
         ObjectId = ACTION_ID_DEALS_RI3
-      ElseIf AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеструктуризация) Then
+      ElseIf AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
         ObjectId = ACTION_ID_DEALS_RD3
-      ElseIf (AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПлановаяПроцедура)) Then
+      ElseIf (AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)) Then
         ObjectId = ACTION_ID_DEALS_UD3
       End If
 
@@ -278,9 +278,9 @@ Namespace ManagerProcedureForms
     Public Function IsPhysicsProcedureKind() As Boolean
       ' These are the three individual-debtor procedures; the same three get their own object ids
       ' in GetObjectIdTypeOfProc.
-      Return (AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеструктуризация) OrElse
-        AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеализация) OrElse
-        AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПлановаяПроцедура))
+      Return (AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+        AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+        AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
     End Function
 
 
@@ -294,17 +294,17 @@ Namespace ManagerProcedureForms
 
       ' Maps the procedure to a template object id; any other procedure gets Guid.Empty, which
       ' finds no template.
-      If (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураКонкурсноеПроизводство)) Then
+      If (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) Then
         Return ACTION_ID_DEALS_RD
-      ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураОтсутствующийДолжник)) Then
+      ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) Then
         Return ACTION_ID_DEALS_UD
-      ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураВнешнееУправление)) Then
+      ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
         Return ACTION_ID_DEALS_RI
-      ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеструктуризация)) Then
+      ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
         Return ACTION_ID_DEALS_RD2
-      ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеализация)) Then
+      ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
         Return ACTION_ID_DEALS_RI2
-      ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПлановаяПроцедура)) Then
+      ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)) Then
         Return ACTION_ID_DEALS_UD2
       End If
 
@@ -330,9 +330,9 @@ Namespace ManagerProcedureForms
 
       ' The case expressions are method calls, evaluated in order on every call.
       Select Case (docId)
-        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураКонкурсноеПроизводство),
-             DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураОтсутствующийДолжник),
-             DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураВнешнееУправление)
+        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew),
+             DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew),
+             DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
 
           ' The claim template depends on both the procedure group and the category; in each group
           ' any other category selects the fictitious-bankruptcy template.
@@ -347,7 +347,7 @@ Namespace ManagerProcedureForms
               newId = ACTION_ID_BANKRUPSY_FICTIOUS_DPO
           End Select
 
-        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеструктуризация)
+        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
 
           Select Case category
             Case ClaimCategory.UnequalCounter
@@ -360,8 +360,8 @@ Namespace ManagerProcedureForms
               newId = ACTION_ID_BANKRUPSY_FICTIOUS_FBU
           End Select
 
-        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеализация),
-             DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПлановаяПроцедура)
+        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization),
+             DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
 
           Select Case category
             Case ClaimCategory.UnequalCounter
@@ -391,17 +391,17 @@ Namespace ManagerProcedureForms
       ' Short procedure names used as the analytics label; any other procedure gives an empty
       ' string.
       Select Case (docId)
-        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураКонкурсноеПроизводство)
+        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
           Return "КП"
-        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураОтсутствующийДолжник)
+        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
           Return "ОД"
-        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураВнешнееУправление)
+        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
           Return "ВУ"
-        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеструктуризация)
+        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
           Return "РД"
-        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПроцедураРеализация)
+        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
           Return "РИ"
-        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПлановаяПроцедура)
+        Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
           Return "УД"
       End Select
 

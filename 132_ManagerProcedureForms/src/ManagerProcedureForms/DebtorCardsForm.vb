@@ -67,7 +67,7 @@ Public Class DebtorCardsForm
         Dim proctype = DBCommon.GetProcedureType(_state.ProcedureID, Nothing)
         ' The handover certificate button is hidden in the designer and shown only for these two
         ' procedure types.
-        If proctype = DBCommon.ManagerProcedureType.tiInTrustManagement OrElse proctype = DBCommon.ManagerProcedureType.tiIndividualBankrupt Then
+        If proctype = DBCommon.ManagerProcedureType.PropertyRealization OrElse proctype = DBCommon.ManagerProcedureType.DeceasedDebtor Then
             btnBankTransferCertificate.Visible = True
         End If
         SetupForm()

@@ -119,7 +119,7 @@ Public Class DocumentActions2
 		' Обработка LORDATEC
 		If PauSonDocIds.Contains(sonDoc) Then
 			' Both procedure comparisons must fail for the dialog to open.
-			If (state.ProcedureID <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Settlement) AndAlso
+			If (state.ProcedureID <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) AndAlso
 				state.ProcedureID <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)) Then
 
 				Dim accountsForm As New DebtorEditorDialog(state.ManProcId)
@@ -190,7 +190,7 @@ Public Class DocumentActions2
 		' User procedure types never take this branch, even for a listed id.
 		If Not DBCommon.IsUserProcedureType(state.ProcedureID) AndAlso OtherDocByFOR.Contains(sonDoc) Then
 			Dim type = DBCommon.GetProcedureType(state.ProcedureID, Nothing)
-			If type = DBCommon.ManagerProcedureType.DO OrElse type = DBCommon.ManagerProcedureType.pro OrElse type = DBCommon.ManagerProcedureType.Incomerequest Then
+			If type = DBCommon.ManagerProcedureType.DebtRestructuring OrElse type = DBCommon.ManagerProcedureType.PropertyRealization OrElse type = DBCommon.ManagerProcedureType.DeceasedDebtor Then
 				ReportLauncher.ShowMassReportDialog(state.ManProcId, state.ProcedureID, state.MainForm, False)
 			Else
 				ReportLauncher.ShowSectionDialog(state.ManProcId, state.ProcedureID, state.MainForm)

@@ -140,14 +140,14 @@ Namespace ManagerProcedureForms
             If Not procRow.Isparent_idNull Then
                 Dim commit As String = String.Empty
                 Select Case procRow.parent_id
-                    Case OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.TemporaryManager)
+                    Case OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.ObservationNew)
                         commit = "Вознаграждение временного управляющего"
-                    Case OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.MonitoringManager), OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.ReassessmentManager)
+                    Case OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedingsNew), OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.AbsentDebtorNew)
                         commit = "Вознаграждение конкурсного управляющего"
-                    Case OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.FIODOManager),
-                        OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.FIDManager)
+                    Case OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.DebtRestructuring),
+                        OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.PropertyRealization)
                         commit = "Вознаграждение финансового управляющего"
-                    Case OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.OutsideManager)
+                    Case OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureType.ExternalManagementNew)
                         commit = "Вознаграждение внешнего управляющего"
                     Case Else
                         commit = "Вознаграждение конкурсного управляющего"

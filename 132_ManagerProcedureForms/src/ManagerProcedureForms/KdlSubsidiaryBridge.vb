@@ -148,13 +148,13 @@ Namespace ManagerProcedureForms
             ' The procedure and its parent are both checked, so a child procedure gets the action
             ' of its parent's type. The first matching type wins, and if none matches, actionId
             ' stays Guid.Empty.
-            If procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrBounty)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrBounty)) Then
+            If procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) Then
                 actionId = New Guid("{00000537-0000-0000-0000-000000000000}")
-            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrCrisListDateActive)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrCrisListDateActive)) Then
+            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) Then
                 actionId = New Guid("{000003F2-0000-0000-0000-000000000000}")
-            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrCrisListDateEnd)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrCrisListDateEnd)) Then
+            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) Then
                 actionId = New Guid("{00000520-0000-0000-0000-000000000000}")
-            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinListDateActive)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinListDateActive)) Then
+            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
                 actionId = New Guid("{000004C0-0000-0000-0000-000000000000}")
             End If
 

@@ -93,7 +93,7 @@ Public Class KommersantMessageBridge
                                               procAssignFoundation,
                                               procStartResolution,
                                               managerAssignResolution,
-                                              DBCommon.GetGuid(DBCommon.GetProcedureType(mpdr.procedure_id, Nothing)).Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Evrono)))
+                                              DBCommon.GetGuid(DBCommon.GetProcedureType(mpdr.procedure_id, Nothing)).Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)))
 
         Dim managerName As String = String.Empty
         Dim managerInn As String = String.Empty

@@ -79,14 +79,14 @@ Namespace ManagerProcedureForms
             ' opens. A match on either procedure_id or p_parent_id blocks it.
             Dim mpdsServer As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
             If mpdsServer.ManagerProcedure.Count > 0 Then
-                If mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) OrElse
-                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) OrElse
-                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ФинансовоеОздоровление)) OrElse
-                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Наблюдение)) OrElse
-                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтсутствующийДолжник)) OrElse
-                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтсутствующийДолжник)) OrElse
-                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВнешнееУправление)) OrElse
-                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВнешнееУправление)) Then
+                If mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)) OrElse
+                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
                     Alert.Info(Nothing, "Данный функционал доступен только в процедурах физлиц (РИ, РД, УД)")
                     Exit Sub
                 End If
@@ -211,9 +211,9 @@ Namespace ManagerProcedureForms
             Else
                 Dim procedureId = dsManagerProcedure.ManagerProcedure(0).procedure_id
                 Dim proc_parent_id = dsManagerProcedure.ManagerProcedure(0).p_parent_id
-                If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмущества) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмущества) OrElse
-                    procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеструктуризацияДолгов) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеструктуризацияДолгов) OrElse
-                    procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.УрегулированиеДолгов) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.УрегулированиеДолгов) Then
+                If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+                    procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                    procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                     Return True
                 Else
                     Return False
@@ -232,9 +232,9 @@ Namespace ManagerProcedureForms
                 Dim parentProcId = dsManagerProcedure.ManagerProcedure(0).p_parent_id
                 If dsManagerProcedure.ManagerProcedure.Count = 0 Then
                     Return False
-                ElseIf (procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмущества) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмущества) _
-                    OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство) _
-                    OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.УрегулированиеДолгов) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.УрегулированиеДолгов)) Then
+                ElseIf (procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) _
+                    OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) _
+                    OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)) Then
                     Return True
                 Else
                     Return False
@@ -250,12 +250,12 @@ Namespace ManagerProcedureForms
         Protected Function CanShowDebtorsMeeting(ByVal sSectionName As String) As Boolean
             Dim dsManagerProcedure As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
             If dsManagerProcedure.ManagerProcedure.Count > 0 AndAlso AMAState.IsBuilderDeptor Then
-                If dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) OrElse
-                dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) OrElse
-                dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтсутствующийДолжник)) OrElse
-                dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтсутствующийДолжник)) OrElse
-                dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВнешнееУправление)) OrElse
-                     dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВнешнееУправление)) Then
+                If dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse
+                dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse
+                dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse
+                dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse
+                dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) OrElse
+                     dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
 
                     Return True
                 End If
@@ -291,7 +291,7 @@ Namespace ManagerProcedureForms
         Protected Function CanOpenAssemblySection(ByVal sSectionName As String) As Boolean
             ' In УД procedures only "AssemblyCreditorSection" may open. Any other name shows an
             ' alert and returns False before the refresh test runs.
-            If Me.IsProcedureOfType(Me.AMAState.ProcedureID, DBCommon.ManagerProcedureType.УрегулированиеДолгов) AndAlso sSectionName <> "AssemblyCreditorSection" Then
+            If Me.IsProcedureOfType(Me.AMAState.ProcedureID, DBCommon.ManagerProcedureType.DeceasedDebtor) AndAlso sSectionName <> "AssemblyCreditorSection" Then
                 Alert.Info(Me.AMAState.MainForm, "Данный вид собраний временно недоступен для процедур УД")
                 Return False
             End If
@@ -431,9 +431,9 @@ Namespace ManagerProcedureForms
             Dim isDevelopersView As Boolean
             If AMAState.CurrentSection.Equals("AssemblyDevelopers") Then
                 If Not AMAState.IsBuilderDeptor OrElse
-                   (AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтсутствующийДолжник)) OrElse
-                    AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) OrElse
-                    AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВнешнееУправление))) Then
+                   (AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse
+                    AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse
+                    AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew))) Then
                     isDevelopersView = Not AMAState.IsBuilderDeptor
                 Else
                     isDevelopersView = True
@@ -442,7 +442,7 @@ Namespace ManagerProcedureForms
                 isDevelopersView = False
             End If
             Dim cCondition As Boolean
-            cCondition = IsProcedureOfType(AMAState.ProcedureID, DBCommon.ManagerProcedureType.УрегулированиеДолгов) AndAlso AMAState.LastAssemblySection <> "AssemblyCreditorSection"
+            cCondition = IsProcedureOfType(AMAState.ProcedureID, DBCommon.ManagerProcedureType.DeceasedDebtor) AndAlso AMAState.LastAssemblySection <> "AssemblyCreditorSection"
             Return isDevelopersView OrElse cCondition
         End Function
 
@@ -451,8 +451,8 @@ Namespace ManagerProcedureForms
                    AMAState.CurrentSection.Equals("Auction2") Then
                 ' Auction sections are kept only when ProcedureID is exactly РИ or КП; parent ids
                 ' are not consulted. Any other procedure moves the view to the massa section.
-                If (Not AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмущества)) AndAlso
-                           Not AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство))) Then
+                If (Not AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) AndAlso
+                           Not AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew))) Then
                     Return True
                 End If
             End If

@@ -59,7 +59,7 @@ Partial Public Class MainController
         End If
         ' Guards direct calls. From the menu, "m" is not listed for Реализация, so it would not be
         ' dispatched here.
-        If (Me.IsProcedureOfType(AMAState.ProcedureID, DBCommon.ManagerProcedureType.Реализация)) Then
+        If (Me.IsProcedureOfType(AMAState.ProcedureID, DBCommon.ManagerProcedureType.PropertyRealization)) Then
             Alert.Warning(Nothing, "Сообщение о результатах инвентаризации НЕ реализовано для процедуры Реализация имущества")
             Exit Sub
         End If
@@ -222,31 +222,31 @@ Partial Public Class MainController
         Dim st As Choose_Efrsb_message_type_settings = New Choose_Efrsb_message_type_settings
         st.ShowOnlyActual = True
         Select Case DBCommon.GetProcedureType(sonDoc, Nothing)
-            Case DBCommon.ManagerProcedureType.Наблюдение, DBCommon.ManagerProcedureType.Упрощенная
+            Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                 st.CurrentProcedureName = "Наблюдение"
                 st.implemented = New String() {"a", "t", "c", "d", "q", "r", "о", "п", "C", ",", "*", "=", "/"}
                 st.actual = New String() {"a", "t", "f", "l", "B", "E", "c", "d", "q", "r", "о", "п", "з", "й", "I", "ё", "ж", "C", "1", ".", ",", "*", "=", "/"}
                 st.implemented_decision_type = New String() {"4", "8", "6", "22", "23", "17", "11"}
                 st.actual_decision_type = New String() {"30", "31", "3", "4", "8", "6", "22", "23", "17", "12", "11", "10"}
-            Case DBCommon.ManagerProcedureType.КонкурсноеПроизводство, DBCommon.ManagerProcedureType.ФинансовоеОздоровление
+            Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings
                 st.CurrentProcedureName = "Конкурсное производство"
                 st.implemented = New String() {"a", "t", "c", "d", "q", "r", "6", "7", "m", "n", "b", "о", "п", "C", ",", "*", "=", "/"}
                 st.actual = New String() {"a", "t", "f", "l", "B", "E", "3", "c", "d", "q", "r", "6", "7", "8", "т", "m", "n", "1", "b", "e", "s", "у", "х", "p", "3", "2", "о", "п", "з", "й", "I", "ё", "ж", "C", ".", ",", "*", "=", "/"}
                 st.implemented_decision_type = New String() {"29", "28", "4", "8", "6", "22", "23", "17", "7"}
                 st.actual_decision_type = New String() {"29", "30", "31", "28", "3", "4", "8", "6", "22", "23", "17", "12", "7", "10", "26", "27"}
-            Case DBCommon.ManagerProcedureType.ОтсутствующийДолжник, DBCommon.ManagerProcedureType.ЗащитаОтЗастройщикаИлиБанкрота
+            Case DBCommon.ManagerProcedureType.AbsentDebtorNew, DBCommon.ManagerProcedureType.AbsentDebtor
                 st.CurrentProcedureName = "Отсутствующий дожник"
                 st.implemented = New String() {"a", "t", "c", "d", "q", "r", "6", "7", "m", "n", "b", "о", "п", "C", ",", "*", "=", "/"}
                 st.actual = New String() {"a", "t", "f", "l", "B", "E", "c", "3", "d", "q", "r", "6", "7", "8", "т", "m", "n", "p", "b", "e", "о", "s", "х", "у", "п", "з", "й", "I", "ё", "ж", "C", "1", "2", ".", ",", "*", "=", "/"}
                 st.implemented_decision_type = New String() {"29", "4", "8", "6", "22", "23", "17", "7", "28"}
                 st.actual_decision_type = New String() {"29", "30", "31", "3", "4", "8", "6", "22", "23", "17", "12", "7", "10", "26", "27", "28"}
-            Case DBCommon.ManagerProcedureType.ВнешнееУправление, DBCommon.ManagerProcedureType.ОсвобождениеИлиОтстранениеАУ
+            Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
                 st.CurrentProcedureName = "Внешнее управление"
                 st.implemented = New String() {"a", "t", "c", "d", "q", "r", "6", "7", "m", "n", "b", "о", "п", "C", ",", "*", "=", "/"}
                 st.actual = New String() {"a", "t", "f", "l", "B", "E", "c", "d", "q", "r", "6", "7", "8", "p", "х", "т", "m", "n", "b", "о", "п", "з", "у", "s", "й", "I", "ё", "ж", "C", "1", "e", ".", ",", "*", "=", "/"}
                 st.implemented_decision_type = New String() {"29", "4", "8", "6", "22", "23", "17", "1"}
                 st.actual_decision_type = New String() {"29", "30", "31", "3", "4", "8", "6", "22", "23", "17", "12", "1", "10", "26", "27"}
-            Case DBCommon.ManagerProcedureType.РеструктуризацияДолгов
+            Case DBCommon.ManagerProcedureType.DebtRestructuring
                 st.CurrentProcedureName = "Реструктуризация долгов"
                 ' "a" and "а" are two different codes here because one of them is a Cyrillic
                 ' letter. Retyping one as the other silently changes which handler runs.
@@ -254,7 +254,7 @@ Partial Public Class MainController
                 st.actual = New String() {"a", "t", "f", "l", "B", "E", "c", "d", "q", "r", "1", "о", "п", "p", "з", "й", "I", "р", "с", "а", "ф", "s", "х", "ц", "b", "e", "у", "ё", "ж", "Z", ".", "*"}
                 st.implemented_decision_type = New String() {"4", "8", "6", "22", "23", "17", "18", "21"}
                 st.actual_decision_type = New String() {"30", "31", "3", "4", "8", "6", "22", "23", "17", "12", "18", "20", "21"}
-            Case DBCommon.ManagerProcedureType.Реализация, DBCommon.ManagerProcedureType.РеализацияДолей
+            Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor
                 st.CurrentProcedureName = "Реализация имущества"
                 st.implemented = New String() {"a", "t", "c", "d", "q", "r", "b", "о", "п", "а", "*"}
                 st.actual = New String() {"a", "t", "f", "l", "B", "E", "c", "d", "q", "r", "b", "e", "s", "у", "х", "p", "2", "о", "п", "з", "й", "I", "а", "ф", "ц", "1", "ё", "ж", "Z", ".", "*"}

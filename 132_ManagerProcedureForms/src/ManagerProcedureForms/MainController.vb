@@ -90,13 +90,13 @@ Namespace ManagerProcedureForms
 			Dim usePermissionCheck As Boolean = False
 			' Each type exists as an old and a new variant, and both count. Each check is a linear
 			' scan of the cached procedure table.
-			Dim isObservation As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationOld) OrElse IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.Observation)
-			Dim isExternalManagement As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagementOld) OrElse IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagement)
-			Dim isCompetitiveProceedings As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsOld) OrElse IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings)
-			Dim isFinancialRecovery As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.FinancialRecoveryOld) OrElse IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.FinancialRecovery)
+			Dim isObservation As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.Observation) OrElse IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew)
+			Dim isExternalManagement As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagement) OrElse IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagementNew)
+			Dim isCompetitiveProceedings As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings) OrElse IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+			Dim isFinancialRecovery As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtor) OrElse IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtorNew)
 			Dim IsBankruptProcedure As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)
-			Dim IsBankruptProcedureMarkedtoDelete As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.PropertySale)
-			Dim IsBankruptProcedureLiberationAU As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.PropertySaleSimplified)
+			Dim IsBankruptProcedureMarkedtoDelete As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization)
+			Dim IsBankruptProcedureLiberationAU As Boolean = IsProcedureOfType(AMAState.ProcedureID, OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor)
 
 			' For example, competitive proceedings give True; observation or debt restructuring
 			' give False.

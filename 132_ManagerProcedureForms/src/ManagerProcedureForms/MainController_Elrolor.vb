@@ -98,7 +98,7 @@ Partial Public Class MainController
         ' or RealizeCreditor. If the user cancels or gives no date, the field stays empty and the
         ' message form still opens.
         If documentSD.ManagerProcedure(0).Isnext_session_dateNull Then
-            If pprocedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.KU) OrElse pprocedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.RealizeCreditor) Then
+            If pprocedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) OrElse pprocedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
                 Dim formED As New FormEntryData(documentSD.ManagerProcedure(0).procedure_start, documentSD.ManagerProcedure(0).manproc_id)
                 formED.ShowDialog()
                 If formED.DialogResult = System.Windows.Forms.DialogResult.OK AndAlso formED.DateTimeCourt <> Nothing Then
@@ -158,7 +158,7 @@ Partial Public Class MainController
         End If
 
         ' The procedure id itself is compared here, not its parent as in PrepareFedresursMessage.
-        If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.RealizeCreditor) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.KU) Then
+        If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
             Dim documentSD As ManagerProcedureDS
             documentSD = BO.ManagerProcedureBO.GetById(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID)
             ' Row 0 is read without a count check. The message is posted whether or not a date was

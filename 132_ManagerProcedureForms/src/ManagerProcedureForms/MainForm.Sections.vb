@@ -167,8 +167,8 @@ Partial Public Class MainController
         ' the creditor section. The Guid.Empty test stops IsPhysical from being called when no
         ' procedure is selected.
         If AMAState.currentAssemblySection = "AssemblyDevelopers" AndAlso AMAState.ProcedureID <> Guid.Empty AndAlso Not DBCommon.ProcedureForPhysical(AMAState.ProcedureID) _
-            AndAlso Not AMAState.ProcedureType.Equals(DBCommon.ManagerProcedureType.BankruptcyPhysical) _
-            AndAlso Not AMAState.ProcedureType.Equals(DBCommon.ManagerProcedureType.Recover) Then
+            AndAlso Not AMAState.ProcedureType.Equals(DBCommon.ManagerProcedureType.ObservationNew) _
+            AndAlso Not AMAState.ProcedureType.Equals(DBCommon.ManagerProcedureType.Observation) Then
             AMAState.CurrentSection = "AssemblyDevelopers"
             AMAState.currentAssemblySection = "AssemblyDevelopers"
         Else

@@ -132,34 +132,34 @@ Partial Public Class ManagerProcedureForm
             ' The parent check is guarded by Isp_parent_idNull because reading a null typed column
             ' throws. For the team flag, the parent is compared against a different type than the
             ' procedure's own.
-            _isGeneralLoaded = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.further_bankrot_v2) _
-                          OrElse _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.bankrot_default) _
-                          OrElse (Not procedureRow.Isp_parent_idNull AndAlso procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.bankrot_default)))
+            _isGeneralLoaded = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor) _
+                          OrElse _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew) _
+                          OrElse (Not procedureRow.Isp_parent_idNull AndAlso procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)))
 
-            IsExtendedStatistics = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Reabilitation) _
-                          OrElse _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.debtor_rehab) _
+            IsExtendedStatistics = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings) _
+                          OrElse _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) _
                           OrElse (Not procedureRow.Isp_parent_idNull AndAlso
-                                  procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.debtor_rehab)))
+                                  procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)))
 
-            IsBankruptcyMode = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.soprovod_v3) _
+            IsBankruptcyMode = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) _
                           OrElse (Not procedureRow.Isp_parent_idNull AndAlso
-                                  procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.soprovod_v3)))
+                                  procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)))
 
-            _isTeamLoaded = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.finans_procedure) _
+            _isTeamLoaded = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation) _
                           OrElse (Not procedureRow.Isp_parent_idNull AndAlso
-                                  procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Termination_of_property_management)))
+                                  procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)))
 
-            _isMeasureLoaded = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.notValid) _
+            _isMeasureLoaded = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement) _
                           OrElse (Not procedureRow.Isp_parent_idNull AndAlso
-                                  procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.notValid_default)))
+                                  procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)))
 
             IsRecoveryMode = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) _
               OrElse (Not procedureRow.Isp_parent_idNull AndAlso
                       procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)))
 
-            IsSanationMode = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PIfirst) _
+            IsSanationMode = (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) _
               OrElse (Not procedureRow.Isp_parent_idNull AndAlso
-                      procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PIfirst)))
+                      procedureRow.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)))
         End If
 
         BuildOtherInformationLabel()
@@ -311,7 +311,7 @@ Partial Public Class ManagerProcedureForm
         ' Continue date, its history and the deposit info carry over only when moving from
         ' PropertyRealization to PIfirst. Any other transition leaves them at the new row's
         ' defaults.
-        If (_previousProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) AndAlso _newProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PIfirst)) Then
+        If (_previousProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) AndAlso _newProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
             If Not ManagerProcedureRow.Isprocedure_continueNull Then
                 rowManagerProcedure.procedure_continue = ManagerProcedureRow.procedure_continue
             End If
@@ -360,7 +360,7 @@ Partial Public Class ManagerProcedureForm
             _generalTab2.ProcedureStatus = ProcedureFinishStatus.Unknown
             ' The continue date survives only on the PropertyRealization to PIfirst move.
             ' Otherwise it stays blank, and the status is reset to Unknown.
-            If ((_previousProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) AndAlso (_newProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PIfirst)) AndAlso (Not _procedureDataSet.ManagerProcedure(0).Isprocedure_continueNull)) Then
+            If ((_previousProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) AndAlso (_newProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) AndAlso (Not _procedureDataSet.ManagerProcedure(0).Isprocedure_continueNull)) Then
                 _generalTab2.ContinueDate = CStr(_procedureRow.procedure_continue)
             End If
             _generalTab2.DeceasedFoundation = _packetRequestParam.DeceasedFoundation
@@ -378,11 +378,11 @@ Partial Public Class ManagerProcedureForm
             Dim pubInfoTabViewModel = JsonConvert.DeserializeObject(Of ManProcPublishInfoTab)(pubInfodJsonString)
             ' Fedresurs message data is kept only when the new type is PIfirst. Newspaper data is
             ' kept only on the PropertyRealization to PIfirst move.
-            If _newProcedureTypeId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.PIfirst) Then
+            If _newProcedureTypeId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
                 pubInfoTabViewModel.FedresursMessageNumber = String.Empty
                 pubInfoTabViewModel.FedresursPublishDate = String.Empty
             End If
-            If Not ((_previousProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) AndAlso (_newProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PIfirst))) Then
+            If Not ((_previousProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) AndAlso (_newProcedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring))) Then
                 pubInfoTabViewModel.NewsPaperNumber = String.Empty
                 pubInfoTabViewModel.NewsPaperMessageNumber = String.Empty
                 pubInfoTabViewModel.NewsPaperPublishDate = String.Empty

@@ -70,7 +70,7 @@ Namespace ManagerProcedureForms
                 End If
                 ' A recovery conversion of a Register procedure is done entirely by MoveRItoUD and
                 ' returns early. None of the transaction, account or folder steps below run.
-                If _formMode = 3 AndAlso IsRecoveryMode AndAlso GetProcedureType(_procedureTypeId, Nothing) = DBCommon.ManagerProcedureType.Register Then
+                If _formMode = 3 AndAlso IsRecoveryMode AndAlso GetProcedureType(_procedureTypeId, Nothing) = DBCommon.ManagerProcedureType.DeceasedDebtor Then
                     Dim newProcedureId As Guid = Guid.Empty
                     Dim moveDao As New MoveRItoUD(DB.g_Connection)
                     Try
@@ -94,7 +94,7 @@ Namespace ManagerProcedureForms
                 End If
                 ' FillProcedureRow runs first so that the folder path reflects the values entered
                 ' on the form. The move stops before starting if that folder already exists.
-                If _formMode = 3 AndAlso IsRecoveryMode AndAlso GetProcedureType(_procedureTypeId, Nothing) = DBCommon.ManagerProcedureType.Reorg Then
+                If _formMode = 3 AndAlso IsRecoveryMode AndAlso GetProcedureType(_procedureTypeId, Nothing) = DBCommon.ManagerProcedureType.DebtRestructuring Then
                     FillProcedureRow(procedureRow)
                     Dim managerFolderPath As String = FileStorageBO.GetProcedureFolderPath(procedureRow.manager_id, procedureRow.deptor_id, procedureRow.procedure_id, Nothing)
                     If Directory.Exists(managerFolderPath) Then

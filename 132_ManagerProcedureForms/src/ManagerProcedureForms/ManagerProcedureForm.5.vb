@@ -60,7 +60,7 @@ Partial Public Class ManagerProcedureForm
 
         ' Deceased-foundation fields are kept only for the absent-debtor procedure type. Every
         ' other type stores -1 and nulls, so stale values cannot survive a type change.
-        If assport.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptAbsentDebtor) Then
+        If assport.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
             DBCommon.SetDbValue(assport, "deceased_foundation", _generalTab2.DeceasedFoundation.FoundationType, DBCommon.DBTypeEnum.Integer)
             DBCommon.SetDbValue(assport, "deceased_resolution_date", _generalTab2.DeceasedFoundation.ResoluteDate, DBCommon.DBTypeEnum.DateTime)
             DBCommon.SetDbValue(assport, "deceased_foundation_date", _generalTab2.DeceasedFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
@@ -167,7 +167,7 @@ Partial Public Class ManagerProcedureForm
     ''' </summary>
     Private Sub NotifyFirstMeeting(assport As ManagerProcedureDS.ManagerProcedureRow)
         Try
-            If assport.procedure_id <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Confidential) Then
+            If assport.procedure_id <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) Then
                 Return
             End If
             If assport.Ispublication_dateNull Then
@@ -254,7 +254,7 @@ Partial Public Class ManagerProcedureForm
 
     Private Sub SyncCurrentRequirements(ByVal assport As ManagerProcedureDS.ManagerProcedureRow)
         ' These two procedure types never get fee claims.
-        If assport.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ChnageBookkeeping) OrElse assport.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.LiquidationAO) Then Return
+        If assport.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew) OrElse assport.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor) Then Return
         ' Создание текущего требования на вознаграждение АУ
         Dim ds = ManagerBO.GetById(_managerId)
         ' The claim contact is matched by the manager's INN. A new contact is created from the

@@ -391,15 +391,15 @@ Partial Public Class ManagerProcedureForm
                                                                                   useTransaction, Nothing).Procedure(0)
         ' With no parent type, or a parent not listed here, commitment stays unset.
         If Not (getProc.Isparent_idNull) Then
-            If (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.BankrotKM) OrElse
-              getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ExFinan)) Then
+            If (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) OrElse
+              getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.AbsentDebtorNew)) Then
                 ccRow.commitment = "Вознаграждение конкурсного управляющего"
-            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.Overview)) Then
+            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ObservationNew)) Then
                 ccRow.commitment = "Вознаграждение временного управляющего"
-            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.Reorganization) OrElse
-                getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.LiquidationFL)) Then
+            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.PropertyRealization)) Then
                 ccRow.commitment = "Вознаграждение финансового управляющего"
-            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ExProduction)) Then
+            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
                 ccRow.commitment = "Вознаграждение внешнего управляющего"
             End If
         End If

@@ -104,7 +104,7 @@ Namespace ManagerProcedureForms
                 ' The move from OppKredOtch to TDeptor is done in memory on the current row and
                 ' tabs, without BO.ManagerProcedureBO.Move. Every other move goes through Move and
                 ' takes the row it returns.
-                If moveData.CurrentProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.OppKredOtch) AndAlso moveData.NewProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.TDeptor) Then
+                If moveData.CurrentProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) AndAlso moveData.NewProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
                     _procedureTypeId = moveData.NewProcedureType.TypeId
                     _procedureRow.procedure_id = moveData.NewProcedureType.TypeId
                     Dim procDs As ProcedureDS
@@ -127,9 +127,9 @@ Namespace ManagerProcedureForms
                     Dim deptorRow As DeptorDS.DeptorRow = deptorDs.Deptor(0)
                     ' In this branch _procedureTypeId was just set to TDeptor, so only the
                     ' empty-name test decides.
-                    If (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.OppKredOtch) OrElse
-                        _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.TDeptor) OrElse
-                        _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AssetInspection)) AndAlso
+                    If (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+                        _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                        _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)) AndAlso
                     (String.IsNullOrEmpty(deptorRow.last_name) OrElse String.IsNullOrEmpty(deptorRow.first_name) OrElse
                     String.IsNullOrEmpty(deptorRow.middle_name)) Then
                         ' Splits on each single whitespace character into at most three parts, so
@@ -159,16 +159,16 @@ Namespace ManagerProcedureForms
 
                     ' Measures are kept only for the move from OppKredOtch to AssetInspection.
                     ' Every other move clears them.
-                    If _previousProcedureTypeId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.OppKredOtch) _
-                        OrElse _procedureTypeId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.AssetInspection) Then
+                    If _previousProcedureTypeId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) _
+                        OrElse _procedureTypeId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                         _measureItems.Clear()
                     End If
 
                     Dim deptorDs As DeptorDS = BO.DeptorBO.GetById(_deptorId)
                     Dim deptorRow As DeptorDS.DeptorRow = deptorDs.Deptor(0)
-                    If (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.OppKredOtch) OrElse
-                            _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.TDeptor) OrElse
-                            _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AssetInspection)) AndAlso
+                    If (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+                            _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                            _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)) AndAlso
                         (String.IsNullOrEmpty(deptorRow.last_name) OrElse
                          String.IsNullOrEmpty(deptorRow.first_name) OrElse
                          String.IsNullOrEmpty(deptorRow.middle_name)) Then
@@ -193,7 +193,7 @@ Namespace ManagerProcedureForms
 
                 ' Runs after either branch. By default Newtonsoft ignores JSON members that
                 ' DebtorPhysicalModel does not map, so those members are not written back.
-                If _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AssetInspection) Then
+                If _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                     Dim ds = BO.DeptorBO.GetById(_deptorId)
                     Dim row As DeptorDS.DeptorRow = ds.Deptor(0)
                     Dim model As DebtorPhysicalModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(row.json)

@@ -72,22 +72,22 @@ Partial Public Class ManagerProcedureForm
     Private Sub BuildOtherInformationLabel()
         Dim labelText As String = "Сведения для отображения в отчете управляющего в разделе ""Иные сведения о "
         Select Case _procedureTypeId
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_CM), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_KDN), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_PSB), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_PSBZ)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor)
                 labelText += "ходе конкурсного производства"":"
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_SP), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_SPZ)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)
                 labelText += "ходе процедуры наблюдения"":"
 
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_VU), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_VUZ)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)
                 labelText += "ходе внешнего управления"":"
 
 
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_PRD)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                 labelText += "ходе проведения процедуры реструктуризации долгов"":"
 
             ' Both EFRSB types get the same section title.
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_EFRSB)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                 labelText += "ходе проведения процедуры реализации имущества должника"":"
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedure_EFRSBRPH)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                 labelText += "ходе проведения процедуры реализации имущества должника"":"
         End Select
 

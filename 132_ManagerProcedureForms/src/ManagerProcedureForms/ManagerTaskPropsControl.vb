@@ -671,15 +671,15 @@ Namespace ManagerProcedureForms
                     ' The wording for the debtor's head depends on the procedure type; any
                     ' procedure other than these two gets the generic sentence with the name
                     ' appended.
-                    If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Наблюдение) Then
+                    If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) Then
                         r = "Направлено уведомление органам управления должника об ограничениях и обязанностях должника в ходе наблюдения в соответствии со ст. 64 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ, а также запрошены сведения об имеющемся имуществе должника."
-                    ElseIf _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Конкурсное_производство) Then
+                    ElseIf _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
                         r = "Направлен запрос руководителю должника с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу бухгалтерской и иной документации должника, печатей, штампов, материальных и иных ценностей конкурсному управляющему на основании абз. 2 п. 2 ст. 126 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ."
                     Else
                         r = String.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", StringUtils.GetTextToPadezh(sroName, OBVEVO.Domain.Declension.Padezh.Нет))
                     End If
                 Case 13
-                    If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина) Then
+                    If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
                         r = "Направлен запрос должнику с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу финансовому управляющему всех имеющихся банковских карт, ценных бумаг, товарно-материальных и иных ценностей."
                     End If
             End Select
@@ -1041,9 +1041,9 @@ Namespace ManagerProcedureForms
                         OBVEVO.Interop.Elrolor.PostElrolorMessage(manProc.manager_id, manProc.procedure_id, manProc.deptor_id, Nothing, outMessage)
                         ' After the introduction message is posted, a datamart statistic is sent
                         ' only for bankruptcy proceedings and citizen property realization.
-                        If manProc.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Конкурсное_производство) Then
+                        If manProc.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
                             DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.IntroductionOfTheProcedure, Nothing)
-                        ElseIf manProc.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмуществаГражданина) Then
+                        ElseIf manProc.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
                             DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.ImplementationOfPropertyOfTheCitizen, Nothing)
                         End If
                     Case "О_собрании_кредиторов"

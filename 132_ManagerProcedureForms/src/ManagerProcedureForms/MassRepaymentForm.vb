@@ -189,19 +189,19 @@ Namespace ManagerProcedureForms
             ' Expert variants share the abbreviation of their base procedure. Any type not listed
             ' returns an empty string.
             Select Case procedureType
-                Case ManagerProcedureType.SeedProcedure, ManagerProcedureType.SeedExpertProcedure
+                Case ManagerProcedureType.CompetitiveProceedingsNew, ManagerProcedureType.CompetitiveProceedings
                     strProcedureType = "КП"
-                Case ManagerProcedureType.SignProcedure, ManagerProcedureType.SignExpertProcedure
+                Case ManagerProcedureType.ObservationNew, ManagerProcedureType.Observation
                     strProcedureType = "Н"
-                Case ManagerProcedureType.CurrentProcedure, ManagerProcedureType.CurrentExpertProcedure
+                Case ManagerProcedureType.AbsentDebtorNew, ManagerProcedureType.AbsentDebtor
                     strProcedureType = "ОД"
-                Case ManagerProcedureType.TemporaryProcedure, ManagerProcedureType.TemporaryExpertProcedure
+                Case ManagerProcedureType.ExternalManagementNew, ManagerProcedureType.ExternalManagement
                     strProcedureType = "ВУ"
-                Case ManagerProcedureType.SimpliedDismissalProcedure
+                Case ManagerProcedureType.DebtRestructuring
                     strProcedureType = "РД"
-                Case ManagerProcedureType.SimplifiedIntroductionProcedure
+                Case ManagerProcedureType.PropertyRealization
                     strProcedureType = "РИ"
-                Case ManagerProcedureType.SimplifiedSupervisionProcedure
+                Case ManagerProcedureType.DeceasedDebtor
                     strProcedureType = "УД"
             End Select
             Return strProcedureType

@@ -218,7 +218,7 @@ Public Class PersonalItemController
 
         Dim procedures As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
 
-        If procedures.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(ManagerProcedureType.case_ps_IAS)) OrElse procedures.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(ManagerProcedureType.case_ps_IAS)) Then
+        If procedures.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(ManagerProcedureType.PropertyRealization)) OrElse procedures.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(ManagerProcedureType.PropertyRealization)) Then
             Return True
         End If
         Return False

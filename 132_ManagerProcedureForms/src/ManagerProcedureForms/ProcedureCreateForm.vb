@@ -763,17 +763,17 @@ Namespace ManagerProcedureForms
             ' unparsable one, is priced as Guid.Empty. To give a new type its own price, add it
             ' both here and in GetCostByProcedureType.
             Select Case procGuid
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaim),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CaseDeptor),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankruptcye),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyeSelfManage),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.Seed),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.SeedSelfManage),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimPhysical),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CaseDeptorPhysical),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimSelfManage),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimPrivateEntrepreneurSelf),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.SeedPhysical)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                     Return GetCostByProcedureType(procGuid)
                 Case Else
                     Return GetCostByProcedureType(Guid.Empty)
@@ -788,15 +788,15 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Public Function GetCostByProcedureType(ProcedureId As Guid) As String
             Select Case ProcedureId
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CaseDeptorPhysical),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimPhysical),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.SeedPhysical)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                     Return "25000"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimSelfManage),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimPrivateEntrepreneurSelf)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)
                     Return "45000"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Seed),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.SeedSelfManage)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor)
                     Return "10000"
                 Case Else
                     Return "30000"
@@ -913,7 +913,7 @@ Namespace ManagerProcedureForms
                 ' type then defaults to a physical-person creditor claim. A Nothing INN throws
                 ' here and the method returns String.Empty.
                 If _courtProcedure.ProcedureType = Guid.Empty AndAlso _courtProcedure.Debtor.Inn.Count = 12 Then
-                    _courtProcedure.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimPhysical)
+                    _courtProcedure.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                 End If
 
                 If Not _courtProcedure.ManProcId = Guid.Empty Then
@@ -928,7 +928,7 @@ Namespace ManagerProcedureForms
                 Else
                     Dim physicalDebtor As New CourtDebtorInfo()
                     If Me.CourtProcInfo.Debtor.Inn.Count = 12 Then
-                        Me.CourtProcInfo.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimPhysical)
+                        Me.CourtProcInfo.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                     End If
                     Dim isPhysic As Boolean = DBCommon.ProcedureForPhysical(Me.CourtProcInfo.ProcedureType)
                     ' For physical debtors the current debtor data is kept instead of the parsed
@@ -1066,7 +1066,7 @@ Namespace ManagerProcedureForms
                 ' rules are chosen.
                 Dim guidProc As Guid = ProcedureBO.GetSystemProcedureIdById(courtProc.ProcedureType)
                 Select Case guidProc
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimPhysical), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CaseDeptorPhysical), DBCommon.GetGuid(DBCommon.ManagerProcedureType.SeedPhysical)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization), DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring), DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                         If Not String.IsNullOrEmpty(courtProc.Debtor.LastName) AndAlso Not String.IsNullOrEmpty(courtProc.Debtor.FirstName) AndAlso String.IsNullOrEmpty(courtProc.Debtor.FullName) Then
                             If Not String.IsNullOrEmpty(courtProc.Debtor.MiddleName) Then
                                 courtProc.Debtor.FullName = StringUtils.FullName(courtProc.Debtor.FirstName, courtProc.Debtor.MiddleName, courtProc.Debtor.LastName)

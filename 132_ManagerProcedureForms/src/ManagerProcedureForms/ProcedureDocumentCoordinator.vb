@@ -79,17 +79,17 @@ Namespace ManagerProcedureForms
 
           ' A procedure id that matches none of these branches leaves the report and document ids
           ' as Guid.Empty, and the generator is still built with them.
-          If DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProcedureBankrupt) = _ProcedureID Or
-            DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProcedureBankruptLegal) = _ProcedureID Then
+          If DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) = _ProcedureID Or
+            DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew) = _ProcedureID Then
             _ReportID = _ManagerReportRecurrenceID
             _DocumentID = _ManagerReportDocumentId
-          ElseIf DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation) = _ProcedureID Then
+          ElseIf DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) = _ProcedureID Then
             _ReportID = _ObservationReportRecurrenceID
             _DocumentID = _ObservationReportDocumentId
-          ElseIf DBCommon.GetGuid(DBCommon.ManagerProcedureType.RealizationProperty) = _ProcedureID Then
+          ElseIf DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) = _ProcedureID Then
             _ReportID = _PropertyRealizationReportRecurrenceID
             _DocumentID = _PropertyRealizationReportDocumentId
-          ElseIf DBCommon.GetGuid(DBCommon.ManagerProcedureType.Discipline) = _ProcedureID Then
+          ElseIf DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) = _ProcedureID Then
             _ReportID = _ProcedureDisciplineReportRecurrenceID
             _DocumentID = _ProcedureDisciplineReportDocumentId
           End If

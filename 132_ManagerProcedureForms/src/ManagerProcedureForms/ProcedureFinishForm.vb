@@ -80,11 +80,11 @@ Namespace ManagerProcedureForms
         Public Function IsProcedureWithFedresursButton() As Boolean Implements IProcedureRegisterFinishExternal.IsProcedureWithFedresursButton
             ' Only these procedure types show the registry message button on the finish page.
             Select Case sonDoc
-                Case GetGuid(ManagerProcedureType.BankruptProcess),
-                     GetGuid(ManagerProcedureType.InstitutionBankrupt),
-                     GetGuid(ManagerProcedureType.FIDManager),
-                     GetGuid(ManagerProcedureType.FIODOManager),
-                     GetGuid(ManagerProcedureType.AmicableTermination)
+                Case GetGuid(ManagerProcedureType.CompetitiveProceedingsNew),
+                     GetGuid(ManagerProcedureType.AbsentDebtorNew),
+                     GetGuid(ManagerProcedureType.PropertyRealization),
+                     GetGuid(ManagerProcedureType.DebtRestructuring),
+                     GetGuid(ManagerProcedureType.DeceasedDebtor)
                     Return True
                 Case Else
                     Return False

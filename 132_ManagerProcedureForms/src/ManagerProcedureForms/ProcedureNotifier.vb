@@ -185,7 +185,7 @@ Public Class ProcedureNotifier
     Private Sub ЗаполнитьДолжникТип(ByVal Должник As Должник, ByVal ПроцедураТип As DBCommon.ManagerProcedureType)
         ' Only these three types mark the debtor as Юр_Лицо. Every other type, including unlisted
         ' ones, gives Физ_Лицо.
-        If ПроцедураТип = DBCommon.ManagerProcedureType.KDLpp OrElse ПроцедураТип = DBCommon.ManagerProcedureType.Eliminator OrElse ПроцедураТип = DBCommon.ManagerProcedureType.EliminatorFiz Then
+        If ПроцедураТип = DBCommon.ManagerProcedureType.DebtRestructuring OrElse ПроцедураТип = DBCommon.ManagerProcedureType.PropertyRealization OrElse ПроцедураТип = DBCommon.ManagerProcedureType.DeceasedDebtor Then
             Должник.тип_лица = Тип_лица.Юр_Лицо
         Else
             Должник.тип_лица = Тип_лица.Физ_Лицо
@@ -195,15 +195,15 @@ Public Class ProcedureNotifier
     Private Sub ЗаполнитьПараметрыПроцедуры(ByVal Процедура As Процедура, ByVal ПроцедураТип As DBCommon.ManagerProcedureType)
         ' Types not listed here leave тип_процедуры at its default value.
         Select Case ПроцедураТип
-            Case DBCommon.ManagerProcedureType.BankruptFiz, DBCommon.ManagerProcedureType.BankruptJur
+            Case DBCommon.ManagerProcedureType.Observation, DBCommon.ManagerProcedureType.ObservationNew
                 Процедура.тип_процедуры = Тип_процедуры.Конкурсное_производство
-            Case DBCommon.ManagerProcedureType.FinRehab, DBCommon.ManagerProcedureType.FinRehabOperating, DBCommon.ManagerProcedureType.FinRehabNonOperating, DBCommon.ManagerProcedureType.FinRehabFiz
+            Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtorNew, DBCommon.ManagerProcedureType.AbsentDebtor
                 Процедура.тип_процедуры = Тип_процедуры.Финансовое_оздоровление
-            Case DBCommon.ManagerProcedureType.MortgageRehab, DBCommon.ManagerProcedureType.MortgageRehabFiz
+            Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
                 Процедура.тип_процедуры = Тип_процедуры.Процедура_Реструтуризации_ипотечного_покрытия
-            Case DBCommon.ManagerProcedureType.KDLpp
+            Case DBCommon.ManagerProcedureType.DebtRestructuring
                 Процедура.тип_процедуры = Тип_процедуры.Внесудебное_банкротство_физлиц
-            Case DBCommon.ManagerProcedureType.Eliminator, DBCommon.ManagerProcedureType.EliminatorFiz
+            Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor
                 Процедура.тип_процедуры = Тип_процедуры.Досудебная_санация
         End Select
     End Sub

@@ -525,9 +525,9 @@ Public Class ProcedureRegistrar
         Dim registerBO As New ProcedureRegisterBO(DB.g_Connection, procedureInfo.ManagerId)
 
         'Заполняем поле Debtor.IsPhysical в соответствии с типом процедуры до сохранения в БД
-        Dim physicalTypes() As Guid = {DBCommon.GetGuid(DBCommon.ManagerProcedureType.ConcursPhysical),
-                DBCommon.GetGuid(DBCommon.ManagerProcedureType.NotPayment),
-                DBCommon.GetGuid(DBCommon.ManagerProcedureType.Rehabilitation)}
+        Dim physicalTypes() As Guid = {DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization),
+                DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor),
+                DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)}
 
         ' Must be set before the save below, because the debtor is written with this flag. Only
         ' these three procedure types count as a physical person.
@@ -544,7 +544,7 @@ Public Class ProcedureRegistrar
         EfrsbDemandController.TryAddNewRowInDB(procedureInfo, DB.g_Connection, Nothing)
 
         If procedureInfo.ProcedureType =
-            DBCommon.GetGuid(DBCommon.ManagerProcedureType.Rehabilitation) Then
+            DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
             SendStatistic(procedureInfo, DMStatisticSections.REG_SelfManagement_converge_procedure)
 
             ' Only for Rehabilitation is the second section sent, and only when the debtor is

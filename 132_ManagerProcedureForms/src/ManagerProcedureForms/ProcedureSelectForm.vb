@@ -909,12 +909,12 @@ Partial Public Class ProcedureSelectForm
             If resultCourt.ProcedureType = Guid.Empty Then
                 If Not String.IsNullOrEmpty(procedure.Inn) Then
                     If procedure.Inn.Length = 12 Then
-                        resultCourt.ProcedureType = GetGuid(ManagerProcedureType.Realizatsiya_lichnogo_imushestva_grazhdanina)
+                        resultCourt.ProcedureType = GetGuid(ManagerProcedureType.PropertyRealization)
                     Else
-                        resultCourt.ProcedureType = GetGuid(ManagerProcedureType.Bankrotstvo_Yuridicheskogo_lica)
+                        resultCourt.ProcedureType = GetGuid(ManagerProcedureType.CompetitiveProceedingsNew)
                     End If
                 Else
-                    resultCourt.ProcedureType = GetGuid(ManagerProcedureType.Bankrotstvo_Yuridicheskogo_lica)
+                    resultCourt.ProcedureType = GetGuid(ManagerProcedureType.CompetitiveProceedingsNew)
                 End If
             End If
 
@@ -952,9 +952,9 @@ Partial Public Class ProcedureSelectForm
             resultCourt.Debtor.Snils = Nothing
 
             Dim physicalProcedures As Guid() = {
-                GetGuid(ManagerProcedureType.Upravlenie_lichnym_imushestvom_grazhdanina),
-                GetGuid(ManagerProcedureType.Realizatsiya_lichnogo_imushestva_grazhdanina),
-                GetGuid(ManagerProcedureType.Samoreguliruemaya_organizatsiya_upravlyauchih)
+                GetGuid(ManagerProcedureType.DebtRestructuring),
+                GetGuid(ManagerProcedureType.PropertyRealization),
+                GetGuid(ManagerProcedureType.DeceasedDebtor)
             }
 
             ' The physical flag follows the procedure type, not the INN length.
@@ -1080,10 +1080,10 @@ Partial Public Class ProcedureSelectForm
     Private Function fp_GetProcedureCost(procedureTypeId As Guid) As String
         ' Fees: "45000" for the validity review type, "25000" for the two individual property
         ' types, "30000" for every other type. Returned as text.
-        If procedureTypeId = GetGuid(ManagerProcedureType.Rassmotrenie_obosnovannosti_zayavleniya_o_priznanii_dolzhnika_bankrotom) Then
+        If procedureTypeId = GetGuid(ManagerProcedureType.ObservationNew) Then
             Return "45000"
-        ElseIf procedureTypeId = GetGuid(ManagerProcedureType.Realizatsiya_lichnogo_imushestva_grazhdanina) OrElse
-               procedureTypeId = GetGuid(ManagerProcedureType.Upravlenie_lichnym_imushestvom_grazhdanina) Then
+        ElseIf procedureTypeId = GetGuid(ManagerProcedureType.PropertyRealization) OrElse
+               procedureTypeId = GetGuid(ManagerProcedureType.DebtRestructuring) Then
             Return "25000"
         Else
             Return "30000"

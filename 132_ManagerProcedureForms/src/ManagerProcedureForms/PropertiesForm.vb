@@ -565,32 +565,32 @@ Public Class PropertiesForm
     ''' </summary>
     Public Sub ApplyProcedureTypeVisibility(procedureType As ManagerProcedureType)
         Select Case procedureType
-            Case ManagerProcedureType.ExternalManagement
+            Case ManagerProcedureType.ExternalManagementNew
                 'для внешнего
                 Me.cbGroupObjectsKM.Visible = False
                 flpShowRequirement.Visible = False
                 cbVAT.Visible = False
                 Me.cbShowProcedureContinueHistory.Visible = False
                 flpConsider.Visible = False
-            Case ManagerProcedureType.Conciliation, ManagerProcedureType.FictitiousBankruptcy
+            Case ManagerProcedureType.ObservationNew, ManagerProcedureType.DebtRestructuring
 
                 Me.cbGroupObjectsKM.Visible = False
                 flpShowRequirement.Visible = False
                 Me.cbVAT.Visible = False
                 flpConsider.Visible = False
-            Case ManagerProcedureType.BankruptcyFL, ManagerProcedureType.SimplifiedBankruptcyProcedure
+            Case ManagerProcedureType.PropertyRealization, ManagerProcedureType.DeceasedDebtor
 
                 Me.cbGroupObjectsKM.Visible = False
                 flpShowRequirement.Visible = False
                 flpDisplay.Visible = False
                 flpConsider.Visible = False
-            Case ManagerProcedureType.CompanyBankruptcy, ManagerProcedureType.PrivateEntrepreneurBankruptcy
+            Case ManagerProcedureType.CompetitiveProceedingsNew, ManagerProcedureType.AbsentDebtorNew
 
                 cbGroupAccountCategory.Visible = False
                 Me.cbGroupObjectsKM.Visible = False
                 flpDisplay.Visible = False
                 flpConsider.Visible = False
-            Case ManagerProcedureType.Observation, ManagerProcedureType.FinancialRecovery, ManagerProcedureType.CompetitiveManagement, ManagerProcedureType.Liquidation
+            Case ManagerProcedureType.Observation, ManagerProcedureType.ExternalManagement, ManagerProcedureType.CompetitiveProceedings, ManagerProcedureType.AbsentDebtor
 
                 cbDashesInTablesReportAuIfEmpty.Visible = False
         End Select

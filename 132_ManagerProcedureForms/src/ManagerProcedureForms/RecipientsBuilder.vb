@@ -28,12 +28,12 @@ Public Class RecipientsBuilder
     ''' <summary>
     ''' Procedure types for which IsRecipientSelectable always returns False, whatever the document.
     ''' </summary>
-    Public Shared ReadOnly ManagerProcedureTypeIds As IEnumerable(Of Guid) = New Guid() {OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Проведение_собрания_кредиторов),
-                   OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Заявление_об_участии_в_судебном_заседании),
-                   OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ходатайство),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.отзыв),
-                   OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.апелляция),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Отправка_жалоб_в_УФРС)}
+    Public Shared ReadOnly ManagerProcedureTypeIds As IEnumerable(Of Guid) = New Guid() {OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew),
+                   OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew),
+                   OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagementNew),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Observation),
+                   OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagement)}
 
     Public Shared ReadOnly Property DocWithoutDebtor As Dictionary(Of Guid, IEnumerable(Of Guid))
         Get

@@ -223,12 +223,12 @@ Namespace ManagerProcedureForms
             Dim applicantText As String = "Заявитель: " & getManagerTitle() & minTabs
             ' For these procedure types the debtor's name, declined, goes between the manager
             ' title and the manager's name.
-            If _procType = DBCommon.ManagerProcedureType.BKR OrElse
-                    _procType = DBCommon.ManagerProcedureType.INPAKT OrElse
-                    _procType = DBCommon.ManagerProcedureType.RTP OrElse
-                    _procType = DBCommon.ManagerProcedureType.KU OrElse
-                    _procType = DBCommon.ManagerProcedureType.OBANKR OrElse
-                    _procType = DBCommon.ManagerProcedureType.CRDTORS Then
+            If _procType = DBCommon.ManagerProcedureType.AbsentDebtorNew OrElse
+                    _procType = DBCommon.ManagerProcedureType.ObservationNew OrElse
+                    _procType = DBCommon.ManagerProcedureType.ExternalManagementNew OrElse
+                    _procType = DBCommon.ManagerProcedureType.CompetitiveProceedingsNew OrElse
+                    _procType = DBCommon.ManagerProcedureType.CompetitiveProceedings OrElse
+                    _procType = DBCommon.ManagerProcedureType.Observation Then
                 applicantText = applicantText & getDeptorName(True) & minTabs
             End If
             applicantText = applicantText & GetManagerName()

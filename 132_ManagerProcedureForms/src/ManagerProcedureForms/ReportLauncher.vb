@@ -82,9 +82,9 @@ Public Class ReportLauncher
         Dim controller As MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
 
         Select Case procedureTypeId
-            Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Banktrupt)
+            Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ateEditDateReportBankrupt, Nothing)
-            Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.HattenSuspension)
+            Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ateEditDateReportSuspension, Nothing)
         End Select
     End Sub

@@ -670,10 +670,10 @@ Public Class ReportPreviewBridge
         ' The procedure type ids are evaluated at run time for each Case. Any other procedure type
         ' keeps Guid.Empty.
         Select Case procedureId
-            Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Bankrupt)
+            Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization)
                 'ИД для справочника по процедуре РИ:
                 dictionaryId = CitizenDictionaryId
-            Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.BankruptLegal)
+            Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                 'ИД для справочника по процедуре РЮЛ:
                 dictionaryId = LegalDictionaryId
         End Select

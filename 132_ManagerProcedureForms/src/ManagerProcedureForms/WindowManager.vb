@@ -97,10 +97,10 @@ Public Class WindowManager
                 If ManagerProcedureListDataTable.ManagerProcedure.Count > 0 Then
                     ' A procedure counts as a power-of-attorney mailing when it, or its parent, is
                     ' a mass renunciation/assignment or mass attorney-change procedure.
-                    If ManagerProcedureListDataTable.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.MassRenunciationAssignmentProcedure)) _
-                 OrElse ManagerProcedureListDataTable.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.MassRenunciationAssignmentProcedure)) _
-                 OrElse ManagerProcedureListDataTable.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.MassChangeAttorneyProcedure)) _
-                 OrElse ManagerProcedureListDataTable.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.MassChangeAttorneyProcedure)) Then
+                    If ManagerProcedureListDataTable.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)) _
+                 OrElse ManagerProcedureListDataTable.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)) _
+                 OrElse ManagerProcedureListDataTable.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization)) _
+                 OrElse ManagerProcedureListDataTable.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization)) Then
                         'массовая рассылка по доверенностям
                         PersonalItemController.CreateInstance(_currentFolder.View)
                         ' Leaving here keeps the meeting-based MassaViewLauncher below from also

@@ -73,19 +73,19 @@ Namespace OBVEVO
         Private Function ProcedureType() As Тип_процедуры
             Dim procType As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(AMAState.ProcedureID, Nothing)
             Select Case procType
-                Case DBCommon.ManagerProcedureType.DeptorMessages, DBCommon.ManagerProcedureType.Kommersant
+                Case DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtor
                     Return Тип_процедуры.АУ
-                Case DBCommon.ManagerProcedureType.Finishing, DBCommon.ManagerProcedureType.Liquidation
+                Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                     Return Тип_процедуры.Наблюдение
-                Case DBCommon.ManagerProcedureType.Restructurization, DBCommon.ManagerProcedureType.ExternalManagement  'перехожу на наблюдение в процедуре восстановления
+                Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement  'перехожу на наблюдение в процедуре восстановления
                     Return Тип_процедуры.Наблюдение
-                Case DBCommon.ManagerProcedureType.Bankruptcy, DBCommon.ManagerProcedureType.AbsentDebtorBankruptcy
+                Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.AbsentDebtorNew
                     Return Тип_процедуры.Конкурсное_производство
-                Case DBCommon.ManagerProcedureType.SamoRasprostranenie
+                Case DBCommon.ManagerProcedureType.PropertyRealization
                     Return Тип_процедуры.НРИ
-                Case DBCommon.ManagerProcedureType.TimeoutRestructurization
+                Case DBCommon.ManagerProcedureType.DebtRestructuring
                     Return Тип_процедуры.Реструктуризация
-                Case DBCommon.ManagerProcedureType.SPread
+                Case DBCommon.ManagerProcedureType.DeceasedDebtor
                     Return Тип_процедуры.НРИ
                 Case Else
                     Throw New Exception(String.Format("Не получается привести тип процедуры {0}", procType))

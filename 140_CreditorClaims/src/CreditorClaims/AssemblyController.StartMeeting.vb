@@ -114,37 +114,37 @@ Namespace CreditorClaims
             ElseIf AssemblyType = BO.AssemblyType.Debtor Then
                 '1)	После нажатия пользователем кнопки "Печать", если собрание имеет вид "Собрание работников должника" или "Собрание представителей участников должника" в соответствии с номером этапа дела о банкротстве пользователю выводится уведомление. 
                 Select Case procId
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Supervision), DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankSupervision)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
                         If currAssemblySource.IsAbsentee Then
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeSupervision)
                         Else
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblySupervision)
                         End If
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.External), DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRecovery)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                         If currAssemblySource.IsAbsentee Then
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeExternal)
                         Else
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyExternal)
                         End If
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Realization), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProceduresMfo)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
                         If currAssemblySource.IsAbsentee Then
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeRealization)
                         Else
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyRealization)
                         End If
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankruptcy), DBCommon.GetGuid(DBCommon.ManagerProcedureType.StartProduce)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                         If currAssemblySource.IsAbsentee Then
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeBankruptcy)
                         Else
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyBanktucy)
                         End If
-                    Case (DBCommon.GetGuid(DBCommon.ManagerProcedureType.Mirovoye))
+                    Case (DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization))
                         If currAssemblySource.IsAbsentee Then
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeWorldRules)
                         Else
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyWorldRules)
                         End If
-                    Case (DBCommon.GetGuid(DBCommon.ManagerProcedureType.Reorganization))
+                    Case (DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
                         If currAssemblySource.IsAbsentee Then
                             documentType = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeReorganization)
                         Else
@@ -165,21 +165,21 @@ Namespace CreditorClaims
                 Else
                     ' In-person meetings pick the template by procedure stage. Stages are grouped
                     ' in pairs that share one template.
-                    If (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Supervision)) OrElse
-                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankSupervision)) Then
+                    If (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)) OrElse
+                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) Then
                         documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblySupervision)
-                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.External)) OrElse
-                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRecovery)) Then
+                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)) OrElse
+                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
                         documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyExternal)
-                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Realization)) OrElse
-                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProceduresMfo)) Then
+                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor)) OrElse
+                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) Then
                         documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyRealization)
-                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankruptcy)) OrElse
-                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.StartProduce)) Then
+                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)) OrElse
+                        (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) Then
                         documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyBankrupct)
-                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Mirovoye)) Then
+                    ElseIf (procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
                         documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyGlobalRule)
-                    ElseIf procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Reorganization) Then
+                    ElseIf procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                         documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyReorganization)
                     ElseIf procId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
                         documentType = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyReorganization)

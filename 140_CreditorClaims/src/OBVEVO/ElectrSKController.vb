@@ -83,19 +83,19 @@ Public Class ElectrSKController
     Private Function ProcedureType() As valvinia.mod.Тип_процедуры
         Dim procedureTypeValue = DBCommon.GetProcedureType(AMAState.ProcedureID, Nothing)
         Select Case procedureTypeValue
-            Case DBCommon.ManagerProcedureType.Bankrupt, DBCommon.ManagerProcedureType.DeptorBankrupt
+            Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor
                 Return valvinia.mod.Тип_процедуры.РеализацияИмущества
-            Case DBCommon.ManagerProcedureType.FinancialRehabilitation, DBCommon.ManagerProcedureType.DeptorFinancialRehabilitation
+            Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings
                 Return valvinia.mod.Тип_процедуры.ФинансовоеОздоровление
-            Case DBCommon.ManagerProcedureType.FinancialRehabilitationSetOff, DBCommon.ManagerProcedureType.DeptorFinancialRehabilitationSetOff
+            Case DBCommon.ManagerProcedureType.AbsentDebtorNew, DBCommon.ManagerProcedureType.AbsentDebtor
                 Return valvinia.mod.Тип_процедуры.ФинансовоеОздоровление
-            Case DBCommon.ManagerProcedureType.PreventBankrupt, DBCommon.ManagerProcedureType.DeptorPreventBankrupt
+            Case DBCommon.ManagerProcedureType.DebtRestructuring, DBCommon.ManagerProcedureType.ExternalManagement
                 Return valvinia.mod.Тип_процедуры.РеструктуризацияДолгов
-            Case DBCommon.ManagerProcedureType.Observation
+            Case DBCommon.ManagerProcedureType.ObservationNew
                 Return valvinia.mod.Тип_процедуры.Наблюдение
-            Case DBCommon.ManagerProcedureType.DeptorExternalManagement
+            Case DBCommon.ManagerProcedureType.ExternalManagementNew
                 Return valvinia.mod.Тип_процедуры.ВнешнееУправление
-            Case DBCommon.ManagerProcedureType.DeptorObservation
+            Case DBCommon.ManagerProcedureType.Observation
                 Return valvinia.mod.Тип_процедуры.Наблюдение
             Case Else
                 Throw New Exception(String.Format("Не получается привести тип процедуры {0}", procedureTypeValue))

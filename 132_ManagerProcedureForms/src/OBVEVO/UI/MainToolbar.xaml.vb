@@ -126,14 +126,14 @@ Partial Public Class MainToolbar
         Else
             Try
                 Dim idProc As Guid = DirectCast(Me.Procedures.State.CurrentProcedure, ProcedureItem).ProcedureID
-                If idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Нематериальный_упр_з) AndAlso
-                            idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Наблюдение_нематериальный) AndAlso
-                             idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Назначение_нематериального_управляющего) AndAlso
-                              idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Нематериальная_реструктуризация) AndAlso
-                               idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Наблюдение_банкротство) AndAlso idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Нематериальная_ликвидация) AndAlso
-                               idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Банкротство_УПР) AndAlso
-                               idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Банкротство_ФЛ) AndAlso
-                               idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Банкротство_ИП) Then
+                If idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) AndAlso
+                            idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation) AndAlso
+                             idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) AndAlso
+                              idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) AndAlso
+                               idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) AndAlso idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew) AndAlso
+                               idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement) AndAlso
+                               idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) AndAlso
+                               idProc <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                     Me.ucManagerReportMenu.Visibility = Windows.Visibility.Hidden
                 Else
                     Me.ucManagerReportMenu.Visibility = Windows.Visibility.Visible

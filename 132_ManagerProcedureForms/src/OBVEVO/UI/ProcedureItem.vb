@@ -215,7 +215,7 @@ Namespace OBVEVO.UI
             Get
                 ' Any procedure id matching none of the three types FLFN, FlDel and FlFin counts
                 ' as an organization. That decides whether the description shows ОГРН or СНИЛС.
-                Return _procedureID <> GetGuid(ManagerProcedureType.FLFN) AndAlso _procedureID <> GetGuid(ManagerProcedureType.FlDel) AndAlso _procedureID <> GetGuid(ManagerProcedureType.FlFin)
+                Return _procedureID <> GetGuid(ManagerProcedureType.DebtRestructuring) AndAlso _procedureID <> GetGuid(ManagerProcedureType.DeceasedDebtor) AndAlso _procedureID <> GetGuid(ManagerProcedureType.PropertyRealization)
             End Get
         End Property
 

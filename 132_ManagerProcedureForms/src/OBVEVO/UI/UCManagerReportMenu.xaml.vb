@@ -85,19 +85,19 @@ Partial Public Class UCManagerReportMenu
         Dim procType = DBCommon.GetProcedureType(CurrentState.ProcedureID, Nothing)
 
         Select Case procType
-            Case DBCommon.ManagerProcedureType.AdministrationProcedure
+            Case DBCommon.ManagerProcedureType.PropertyRealization
                 SetMenuItemsForRI()
-            Case DBCommon.ManagerProcedureType.PersonalAdministrationProcedure
+            Case DBCommon.ManagerProcedureType.DebtRestructuring
                 SetMenuItemsForRD()
-            Case DBCommon.ManagerProcedureType.VoluntaryLiquidation
+            Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew
                 SetMenuItemsForKP()
-            Case DBCommon.ManagerProcedureType.Bankruptcy
+            Case DBCommon.ManagerProcedureType.ObservationNew
                 SetMenuItemsForN()
-            Case DBCommon.ManagerProcedureType.DebtRestrProcedure
+            Case DBCommon.ManagerProcedureType.AbsentDebtorNew
                 SetMenuItemsForODN()
-            Case DBCommon.ManagerProcedureType.CrisisProductionProcedure
+            Case DBCommon.ManagerProcedureType.DeceasedDebtor
                 SetMenuItemsForUD()
-            Case DBCommon.ManagerProcedureType.ManualDebtComp
+            Case DBCommon.ManagerProcedureType.ExternalManagementNew
                 SetMenuItemsForVU()
         End Select
     End Sub
@@ -329,7 +329,7 @@ Partial Public Class UCManagerReportMenu
         ' True for external management and also for manual debt compensation. Every other type
         ' passes False.
         Dim externalManagement As Boolean = managerProcedureType.Equals(DBCommon.ManagerProcedureType.ExternalManagement) _
-                                            OrElse managerProcedureType.Equals(DBCommon.ManagerProcedureType.ManualDebtComp)
+                                            OrElse managerProcedureType.Equals(DBCommon.ManagerProcedureType.ExternalManagementNew)
 
         Using dialog As New MailOutDialog(CurrentState.ManProcId, AmaState.CurrentManager.Id, externalManagement)
             If dialog.ShowDialog(CurrentState.MainForm) = DialogResult.OK Then

@@ -101,7 +101,7 @@ Public Class UCMenuState
             If i = 0 Then
                 ' The special-account request submenu is offered only for FlFin and FlDel
                 ' procedures.
-                If type = DBCommon.ManagerProcedureType.FlFin OrElse type = DBCommon.ManagerProcedureType.FlDel Then
+                If type = DBCommon.ManagerProcedureType.PropertyRealization OrElse type = DBCommon.ManagerProcedureType.DeceasedDebtor Then
 
                     Dim packetRequest As New List(Of UIActionBase)
                     packetRequest.Add(New UIAction("Сформировать заявку", "CreateSpecialAccountApplication"))
