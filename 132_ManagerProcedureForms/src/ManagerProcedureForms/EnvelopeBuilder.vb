@@ -145,8 +145,8 @@ Module EnvelopeBuilder
       ' Requires the manager row to exist, since it supplies every sender address field.
       Dim pRow = ManagerBO.GetById(managerGuid).Manager(0)
 
-      If procedureGuid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
-         procedureGuid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
+      If procedureGuid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) OrElse
+         procedureGuid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
          Data.FromName = GetSenderName(managerGuid, procedureGuid, debtor, Padezh.Impetious)
          Data.FromNameGenitive = Data.FromName
          Data.FromNameDative = GetSenderName(managerGuid, procedureGuid, debtor, Padezh.Dative)

@@ -365,7 +365,7 @@ Namespace ManagerProcedureForms
             Dim procedureId As Guid = managerProcedureRow.procedure_id
             ' This procedure type stops here with an info message. Because of this, its Case in
             ' the template selection below is reached only through a parent procedure id.
-            If procedureId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtor) Then
+            If procedureId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                 OBVEVO.Common.Alert.Info(Nothing, "Формирование уведомлений из данного раздела находится в стадии разработки." & vbCrLf & "Перейдите в раздел Собрания, чтобы подготовить уведомления.")
 
                 Return
@@ -385,22 +385,22 @@ Namespace ManagerProcedureForms
             ' A procedure id that matches no case leaves T at Guid.Empty, and then no form is
             ' shown.
             Select Case parentProcId
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtor),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtorNew)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.LaterMeeting)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Observation),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.LaterMeeting)
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                     T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NewMeetingLaterReport)
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagement),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagementNew)
                     T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NewMeetingWithReplacement)
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagementNew),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagement)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                     T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.PostponementOfTheMeeting)
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)
                     T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.OBFIAVSM)
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtorNew),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtor)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor)
                     T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotificationOfTheCourtsDecisionToCancel)
             End Select
             ' Any exception in this block, including one raised while the form is shown, is

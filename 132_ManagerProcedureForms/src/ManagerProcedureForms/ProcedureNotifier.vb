@@ -197,9 +197,9 @@ Public Class ProcedureNotifier
         Select Case ПроцедураТип
             Case DBCommon.ManagerProcedureType.Observation, DBCommon.ManagerProcedureType.ObservationNew
                 Процедура.тип_процедуры = Тип_процедуры.Конкурсное_производство
-            Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtorNew, DBCommon.ManagerProcedureType.AbsentDebtor
+            Case DBCommon.ManagerProcedureType.AbsentDebtor, DBCommon.ManagerProcedureType.AbsentDebtorNew, DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
                 Процедура.тип_процедуры = Тип_процедуры.Финансовое_оздоровление
-            Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
+            Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings
                 Процедура.тип_процедуры = Тип_процедуры.Процедура_Реструтуризации_ипотечного_покрытия
             Case DBCommon.ManagerProcedureType.DebtRestructuring
                 Процедура.тип_процедуры = Тип_процедуры.Внесудебное_банкротство_физлиц

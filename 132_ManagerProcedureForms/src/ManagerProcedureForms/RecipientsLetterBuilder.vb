@@ -223,12 +223,12 @@ Namespace ManagerProcedureForms
             Dim applicantText As String = "Заявитель: " & getManagerTitle() & minTabs
             ' For these procedure types the debtor's name, declined, goes between the manager
             ' title and the manager's name.
-            If _procType = DBCommon.ManagerProcedureType.AbsentDebtorNew OrElse
-                    _procType = DBCommon.ManagerProcedureType.ObservationNew OrElse
+            If _procType = DBCommon.ManagerProcedureType.DebtRestructuring OrElse
+                    _procType = DBCommon.ManagerProcedureType.AbsentDebtorNew OrElse
                     _procType = DBCommon.ManagerProcedureType.ExternalManagementNew OrElse
+                    _procType = DBCommon.ManagerProcedureType.PropertyRealization OrElse
                     _procType = DBCommon.ManagerProcedureType.CompetitiveProceedingsNew OrElse
-                    _procType = DBCommon.ManagerProcedureType.CompetitiveProceedings OrElse
-                    _procType = DBCommon.ManagerProcedureType.Observation Then
+                    _procType = DBCommon.ManagerProcedureType.DeceasedDebtor Then
                 applicantText = applicantText & getDeptorName(True) & minTabs
             End If
             applicantText = applicantText & GetManagerName()

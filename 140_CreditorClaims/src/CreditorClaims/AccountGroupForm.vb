@@ -101,17 +101,17 @@ Public Class AccountGroupForm
 
         ' Procedure types not listed send an empty code.
         Select Case procedureType
-            Case DBCommon.ManagerProcedureType.Observation, DBCommon.ManagerProcedureType.ObservationBk
+            Case DBCommon.ManagerProcedureType.Observation, DBCommon.ManagerProcedureType.ObservationNew
                 procedureCode = "Н"
-            Case DBCommon.ManagerProcedureType.Receivership, DBCommon.ManagerProcedureType.ReceivershipBk
+            Case DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.CompetitiveProceedingsNew
                 procedureCode = "КП"
-            Case DBCommon.ManagerProcedureType.ExternalManagement, DBCommon.ManagerProcedureType.ExternalManagementBk
+            Case DBCommon.ManagerProcedureType.ExternalManagement, DBCommon.ManagerProcedureType.ExternalManagementNew
                 procedureCode = "ВУ"
-            Case DBCommon.ManagerProcedureType.FinancialRecovery, DBCommon.ManagerProcedureType.FinancialRecoveryBk
+            Case DBCommon.ManagerProcedureType.AbsentDebtor, DBCommon.ManagerProcedureType.AbsentDebtorNew
                 procedureCode = "ОД"
             Case DBCommon.ManagerProcedureType.DebtRestructuring
                 procedureCode = "РД"
-            Case DBCommon.ManagerProcedureType.PropertySale
+            Case DBCommon.ManagerProcedureType.PropertyRealization
                 procedureCode = "РИ"
         End Select
 

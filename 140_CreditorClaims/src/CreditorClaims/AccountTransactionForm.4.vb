@@ -61,8 +61,8 @@ Partial Public Class AccountTransactionForm
 
          ' Income in these three procedure groups is also left out of the AU report, so the
          ' tooltip says so.
-         If (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PCreditor)) OrElse (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.SZ)) OrElse
-            (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PDebtor)) Then
+         If (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) OrElse
+            (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
             ttHelp.SetToolTip(pbConfirmedHelp, "Неподтвержденные записи доходов не учитываются " & vbCrLf & "в отчете АУ и в отчете об использовании денежных средств")
          Else
             ttHelp.SetToolTip(pbConfirmedHelp, "Неподтвержденные записи доходов не учитываются " & vbCrLf & "в отчете об использовании денежных средств")

@@ -334,7 +334,7 @@ Partial Public Class AccountTransactionForm
                     ' these branches changes which section is reported.
                     If _isAmountEdited Then
                         If GetManProcRow IsNot Nothing AndAlso DBCommon.GetProcedureType(GetManProcRow.procedure_id, _dbTransaction) =
-                            DBCommon.ManagerProcedureType.SubsidiaryResource Then
+                            DBCommon.ManagerProcedureType.PropertyRealization Then
                             controller.DoSendStatisticToDatamart(Interop.Datamart.
                                                              DMStatisticSections.Statistic_CostsByTypeOfSubsidiaryResources, _dbTransaction)
                         End If

@@ -284,7 +284,7 @@ Partial Public Class ActionDocumentForm
 
         ' Only for the two court-application procedure types: if filtered parameters exist and the
         ' next session date is empty, the user is asked for it.
-        If _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyApplicationCourts)) OrElse _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ApplicationCourtsForInsolvent)) Then
+        If _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) OrElse _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
             If HasFilteredProps AndAlso ProcedureCache.ManagerProcedure(0).Isnext_session_dateNull Then
                 Dim nextSessionWindow As New FormEntryData(ProcedureCache.ManagerProcedure(0).procedure_start, ProcedureCache.ManagerProcedure(0).manproc_id)
                 nextSessionWindow.ShowDialog()

@@ -288,7 +288,7 @@ Partial Public Class ActionDocumentForm
                                             ' Under this procedure type a participant votes when
                                             ' it has no claim, no pawn claim and VoteNotAllClaims
                                             ' is not set, or when CanVote is set.
-                                            If topProcedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyOnReconstruction)) Then
+                                            If topProcedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
                                                 row(5) = (participantItem.ClaimSum = 0 AndAlso participantItem.ClaimPawnSum = 0 AndAlso Not participantItem.VoteNotAllClaims) _
                                                                 OrElse participantItem.CanVote
                                             Else
@@ -325,7 +325,7 @@ Partial Public Class ActionDocumentForm
                                             If topProcedureId.Equals(Guid.Empty) Then
                                                 topProcedureId = _procedureId
                                             End If
-                                            If topProcedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyOnReconstruction)) Then
+                                            If topProcedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
                                                 row(5) = (participantItem.ClaimSum = 0 AndAlso participantItem.ClaimPawnSum = 0 AndAlso Not participantItem.VoteNotAllClaims) _
                                                                 OrElse participantItem.CanVote
                                             Else

@@ -95,7 +95,7 @@ Partial Public Class ActionDocumentForm
                             dr = DeptorBO.GetById(AMAState.DebtorID).Deptor(0)
                             If Not dr.IsogrnNull AndAlso dr.ogrn.Length = 15 Then isOGRN = True
                         Else
-                            isOGRNIP = managProc.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)
+                            isOGRNIP = managProc.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                         End If
                         rowParam1.value = InquiryTextBuilder.BuildInquiryText(CInt(_mailOutRecord.type_request), declarationDate, AMAState.IsPhysicalDeptor, isOGRN, isOGRNIP)
                     End If

@@ -89,8 +89,8 @@ Public Class SectionNavigator
                 Case "MassaSection"
 
                     Dim dsType As OBVEVO.Data.ManagerProcedureDS = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(state.ManProcId)
-                    If dsType.ManagerProcedure.Count > 0 AndAlso (dsType.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ConcursProductionInner)) OrElse dsType.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ConcursProductionInner)) OrElse _
-                        dsType.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ConcursProduction)) OrElse dsType.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ConcursProduction))) Then
+                    If dsType.ManagerProcedure.Count > 0 AndAlso (dsType.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)) OrElse dsType.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)) OrElse _
+                        dsType.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization)) OrElse dsType.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization))) Then
                         PersonalItemController.CreateInstance(Controller.View)
                     Else
                         EstateController.Initialize(Controller.View)

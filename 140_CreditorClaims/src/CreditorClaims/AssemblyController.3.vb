@@ -58,31 +58,31 @@ Namespace CreditorClaims
 			Dim doc_t As ActionDocumentDS
 			'исходя из типа ПБ проверяем по базе наличие уведомления о размещении сообщения
 			Select Case procedure_id
-				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБКонтрольПередачиИмущества), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБКонкурсноеПроизводство)
+				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)
 					If a.IsAbsentee Then
 						doc_id = New Guid("00002916-0000-0000-0000-000000000000")
 					Else
 						doc_id = New Guid("00002915-0000-0000-0000-000000000000")
 					End If
-				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБНаблюдение), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБПодготовкаКРМ)
+				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
 					If a.IsAbsentee Then
 						doc_id = New Guid("00002914-0000-0000-0000-000000000000")
 					Else
 						doc_id = New Guid("00002913-0000-0000-0000-000000000000")
 					End If
-				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБВзыскание), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБРеализацияИмущества)
+				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
 					If a.IsAbsentee Then
 						doc_id = New Guid("0000291A-0000-0000-0000-000000000000")
 					Else
 						doc_id = New Guid("00002919-0000-0000-0000-000000000000")
 					End If
-				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБВнешнееУправление), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБФинансовоеОздоровление)
+				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
 					If a.IsAbsentee Then
 						doc_id = New Guid("00002918-0000-0000-0000-000000000000")
 					Else
 						doc_id = New Guid("00002917-0000-0000-0000-000000000000")
 					End If
-				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБРеструктуризацияДолгов)
+				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
 					If a.IsAbsentee Then
 						doc_id = New Guid("0000291c-0000-0000-0000-000000000000")
 					Else
@@ -99,13 +99,13 @@ Namespace CreditorClaims
 				Dim procedureName As String = String.Empty
 
 				Select Case managerProcedureDS.ManagerProcedure(0).p_parent_id
-					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБВзыскание)
+					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor)
 						procedureName = "ОДс - старая редакция"
-					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБКонкурсноеПроизводство)
+					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)
 						procedureName = "КПс - старая редакция"
-					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБНаблюдение)
+					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)
 						procedureName = "Нс - старая редакция"
-					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБВнешнееУправление)
+					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)
 						procedureName = "ВУс - старая редакция"
 				End Select
 
@@ -279,7 +279,7 @@ Namespace CreditorClaims
 										assemblyId = DirectCast(Me, IAmaController).AMAState.ProcedureID
 									End If
 
-									If assemblyId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБРеструктуризацияДолгов)) Then
+									If assemblyId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
 										' And binds tighter than Or here, so this is (no claim
 										' sum, no pledge sum and not VoteNotAllClaims) or CanVote.
 										' Example: ClaimSum 0, ClaimPawnSum 0, VoteNotAllClaims
@@ -327,7 +327,7 @@ Namespace CreditorClaims
 										assemblyId = DirectCast(Me, IAmaController).AMAState.ProcedureID
 									End If
 
-									If assemblyId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБРеструктуризацияДолгов)) Then
+									If assemblyId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
 										' Same precedence as the physical-person branch: (zero
 										' claim, zero pledge, not VoteNotAllClaims) or CanVote.
 										haveVote = participant.ClaimSum = 0 AndAlso participant.ClaimPawnSum = 0 AndAlso Not participant.VoteNotAllClaims OrElse participant.CanVote

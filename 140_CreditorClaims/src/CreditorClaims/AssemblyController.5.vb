@@ -248,10 +248,10 @@ Partial Public Class AssemblyController
             If (procedureDS.ManagerProcedure.Count > 0) Then
                 Dim row = procedureDS.ManagerProcedure(0)
                 Dim ids As Guid() = {
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИсполнениеПолномочийЛиквидатора),
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИсполнениеПолномочийВЦелахПроведенияНаблюденияВДелеОБанкротстве),
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИсполнениеПолномочийПоВедениюПроцедурыРеструктуризацииДолгов),
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИсполнениеПолномочийПоРеализацииИмущества)}
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew),
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew),
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring),
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)}
                 ' The liquidation-report statistic is counted only for these four procedure types.
                 If ids.Contains(row.procedure_id) Then
                     baseController.DoSendStatisticToDatamart(DMStatisticSections.DMOutputCreateEndLiquidation, Nothing)

@@ -569,9 +569,9 @@ Partial Public Class AssemblyController
             Return
         End If
 
-        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.sam_extend)
-        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.liquidation)
-        Dim imcomplete As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.imcomplite)
+        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
+        Dim imcomplete As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim essentialQuestions As IEnumerable(Of String) =
             eEfrsbSetting.Questions.MainQuestions.Select(Function(el) el.Text)
@@ -596,9 +596,9 @@ Partial Public Class AssemblyController
         If AssemblyType <> AssemblyType.Assembly Then
             Return False
         End If
-        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.sam_extend)
-        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.liquidation)
-        Dim imcomplite As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.imcomplite)
+        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
+        Dim imcomplite As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim arrSam = New Guid() {extend, liquidation, imcomplite}
         If Not arrSam.Contains(activeSamId) Then
@@ -660,9 +660,9 @@ Partial Public Class AssemblyController
             Return
         End If
 
-        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.sam_extend)
-        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.liquidation)
-        Dim imcomplite As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.imcomplite)
+        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
+        Dim imcomplite As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim newValue As Boolean = False
         If (activeSamId = extend) Then

@@ -137,7 +137,7 @@ Public Class CalendarActionHandler
         If WorkersForAnalyzeNoCovered.Contains(workId) Then
             ' For ZPPBP and VZ procedures, control falls through to the checks below. None of
             ' these ids appears in the other lists, so the call then returns False.
-            If Not cal_group_title.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ZPPBP)) AndAlso Not cal_group_title.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.VZ)) Then
+            If Not cal_group_title.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) AndAlso Not cal_group_title.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)) Then
                 Dim frmAccounts As New DebtorForm(cal_group_title.ManProcId)
                 frmAccounts.tabProps.SelectedTab = frmAccounts.tabAccount
                 ' The hint is raised from Shown so that it appears over the visible accounts form
@@ -207,7 +207,7 @@ Public Class CalendarActionHandler
             Dim man_proc_type As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(cal_group_title.ProcedureID, Nothing)
             ' RDG, RIG and ZPPSDFL get the mass report preview. All other procedure types get the
             ' single report preview.
-            If (man_proc_type = DBCommon.ManagerProcedureType.RDG) OrElse (man_proc_type = DBCommon.ManagerProcedureType.RIG) OrElse (man_proc_type = DBCommon.ManagerProcedureType.ZPPSDFL) Then
+            If (man_proc_type = DBCommon.ManagerProcedureType.DebtRestructuring) OrElse (man_proc_type = DBCommon.ManagerProcedureType.PropertyRealization) OrElse (man_proc_type = DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                 ReportPreviewLauncher.PreviewMassReport(cal_group_title.ManProcId, cal_group_title.ProcedureID, cal_group_title.MainForm, False)
             Else
                 ReportPreviewLauncher.PreviewReport(cal_group_title.ManProcId, cal_group_title.ProcedureID, cal_group_title.MainForm)

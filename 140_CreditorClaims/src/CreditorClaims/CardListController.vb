@@ -153,7 +153,7 @@ Public Class CardListController
     Protected Overridable Sub DoPrintTransferCertificate()
         Dim documentID As Guid
         ' The certificate template depends on the procedure type.
-        If DBCommon.GetProcedureType(MyState.ProcedureID, Nothing) = DBCommon.ManagerProcedureType.PlaceNotificationAboutIncreaseReserve Then
+        If DBCommon.GetProcedureType(MyState.ProcedureID, Nothing) = DBCommon.ManagerProcedureType.PropertyRealization Then
             documentID = New Guid("{00002903-0000-0000-0000-000000000000}")
         Else
             documentID = New Guid("{00002948-0000-0000-0000-000000000000}")

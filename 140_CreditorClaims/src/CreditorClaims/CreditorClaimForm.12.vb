@@ -101,9 +101,9 @@ Partial Public Class CreditorClaimForm
 
         ' The data is reloaded only for these three procedure types. For any other type the loop
         ' reuses _itemListData as it already stands, so it must have been loaded before this call.
-        If ManagerProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.FZ_367) OrElse
-                ManagerProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.FZ_NSO) OrElse
-                ManagerProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Change_of_People_FZ_367) _
+        If ManagerProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                ManagerProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+                ManagerProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) _
         Then
             _itemListData = ItemListBO.GetByManprocIdAndisPersonal(ClaimId2)
         End If

@@ -519,9 +519,9 @@ Partial Public Class CreditorClaimForm
 	''' </summary>
 	Private Overloads Shared Function IsSpecialProcedure(ByVal manProcId As Guid) As Boolean
 		Dim proc_type As ManagerProcedureType = GetProcedureType(manProcId, Nothing)
-		Return proc_type = ManagerProcedureType.ManProcArbitr OrElse proc_type =
-			   ManagerProcedureType.ManProcChangesBankruptcy OrElse proc_type =
-			   ManagerProcedureType.ManProcReAbuseBankruptcy
+		Return proc_type = ManagerProcedureType.DebtRestructuring OrElse proc_type =
+			   ManagerProcedureType.PropertyRealization OrElse proc_type =
+			   ManagerProcedureType.DeceasedDebtor
 	End Function
 #End Region
 

@@ -102,7 +102,7 @@ Namespace CreditorClaims
 
             ' The not-voting checkbox exists only for arbitration procedures (directly or by
             ' parent), queue mode 3, parts 1 and 2.
-            If parentManProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Arbitration) AndAlso FormMode = 3 Then
+            If parentManProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) AndAlso FormMode = 3 Then
                 If Part = 1 OrElse Part = 2 Then
                     chbClaimIsNotVote.Visible = True
                     chbClaimIsNotVote.Checked = currentCreditorClaim.claim_is_note_vote
@@ -198,8 +198,8 @@ Namespace CreditorClaims
                 parentManProcId = ManagerProcedureType
             End If
             Return lblPercRate.Visible AndAlso
-                parentManProcId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Realization) AndAlso
-                parentManProcId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.BuyingUpomochenLicaredi)
+                parentManProcId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) AndAlso
+                parentManProcId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
         End Function
 
         Private Sub RefreshClaimView()

@@ -181,7 +181,7 @@ Namespace CreditorClaims
 
             Dim result As Guid
             Select Case ProcID
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Prof), DBCommon.GetGuid(DBCommon.ManagerProcedureType.Ozdp), DBCommon.GetGuid(DBCommon.ManagerProcedureType.Vnesh)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
 
                     Select Case preference
                         Case CreditorPreference.UnequalCounter    ' "в пользу кредитора"
@@ -193,7 +193,7 @@ Namespace CreditorClaims
                         Case Else  'при открытии исх данных "заявление должника о признании недействительной сделки в рамках процедуры"
                             result = MeetingDeactivationDebtorDealGroupId
                     End Select
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                     Select Case preference
                         Case CreditorPreference.UnequalCounter    ' "в пользу кредитора"
                             result = Me.VDDeactivationCreditorDealGroupId
@@ -206,7 +206,7 @@ Namespace CreditorClaims
                     End Select
                 ' VU and UD share the RI* groups. Their debtor fallback reuses the VD debtor
                 ' group, so РД, РИ and УД all open the same debtor application.
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU), DBCommon.GetGuid(DBCommon.ManagerProcedureType.UD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization), DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                     Select Case preference
                         Case CreditorPreference.UnequalCounter    ' "в пользу кредитора"
                             result = Me.RIDeactivationCreditorDealGroupId
@@ -232,17 +232,17 @@ Namespace CreditorClaims
         ''' <returns>Название процедуры.</returns>
         Private Function GetReportTypeByProcedure(ByVal ProcID As Guid) As String
             Select Case ProcID
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Prof)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                     GetReportTypeByProcedure = "КП"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Ozdp)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
                     GetReportTypeByProcedure = "ОД"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Vnesh)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                     GetReportTypeByProcedure = "ВУ"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                     GetReportTypeByProcedure = "РД"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                     GetReportTypeByProcedure = "РИ"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.UD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                     GetReportTypeByProcedure = "УД"
                 Case Else
                     GetReportTypeByProcedure = String.Empty
@@ -258,17 +258,17 @@ Namespace CreditorClaims
             Dim result As Guid
 
             Select Case ProcID
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Prof)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                     result = Me._TradeDeactivationGroupId
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Ozdp)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
                     result = Me.RazrResult
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Vnesh)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                     result = Me.OtchetKURefId
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                     result = Me.ProfOsparivanie_p1
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                     result = Me.LossExtraction_p1
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.UD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                     result = Me.OtchetRyn
             End Select
 
@@ -290,7 +290,7 @@ Namespace CreditorClaims
             Try
                 ' Applications are refused in the observation procedure before any template lookup
                 ' happens.
-                If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Naljud) Then
+                If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) Then
                     Alert.Info(DirectCast(Nothing, IWin32Window), "Формирование искового заявления по выбранному основанию недоступно в процедуре наблюдения в соответствии со ст. 66 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ")
                 Else
                     Dim report_type_ID As Guid
@@ -384,7 +384,7 @@ Namespace CreditorClaims
             ' m_messageText keeps its earlier value when documentId matches neither branch. The
             ' Open button handler sends whatever is stored there.
             If documentId = 10557 Then
-                If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD) Then
+                If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
                     fictuousDocumentId = Me.VuOsparivanie_p1
                 End If
 
@@ -395,11 +395,11 @@ Namespace CreditorClaims
 
             ' The action id is set only for VU, VD and UD. Other procedures query with Guid.Empty
             ' as the action id.
-            If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU) Then
+            If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
                 fictuousActionId = RdLoss_p1
-            ElseIf Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD) Then
+            ElseIf Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
                 fictuousActionId = RdOsparivanie_p1
-            ElseIf Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.UD) Then
+            ElseIf Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                 fictuousActionId = UdOtchetRn
             End If
 
@@ -451,7 +451,7 @@ Namespace CreditorClaims
         'task 62506-04-10
         Public Function IsPhysicsProcedureType() As Boolean
             ' Only VD, VU and UD count as physics procedures here.
-            Return Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.UD)
+            Return Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
         End Function
     End Class
 

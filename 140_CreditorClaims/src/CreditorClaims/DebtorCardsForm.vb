@@ -80,8 +80,8 @@ Public Class DebtorCardsForm
 
         Dim procedureType = OBVEVO.Data.DBCommon.GetProcedureType(CType(State, CardListState).ProcedureID, Nothing)
         ' The handover act is offered only for arbitration and conservation procedures.
-        If procedureType = OBVEVO.Data.DBCommon.ManagerProcedureType.Arbitration OrElse
-        procedureType = OBVEVO.Data.DBCommon.ManagerProcedureType.Conservation Then
+        If procedureType = OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization OrElse
+        procedureType = OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor Then
             btnBankTransferCertificate.Visible = True
         End If
         AutoScaleIfNeed()

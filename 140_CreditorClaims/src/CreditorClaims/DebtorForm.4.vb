@@ -166,7 +166,7 @@ Partial Public Class DebtorForm
         _flagFirst = _debtorId = Guid.Empty
         _flagSecond = DBCommon.ProcedureForPhysical(_managerProcedureId)
         ' The deregistered checkbox is shown only for the deceased-physical procedure type.
-        cbDeregistered.Visible = _managerProcedureId = CType(DBCommon.GetGuid(CType(DBCommon.ManagerProcedureType.ДолжникФизическоеЛицоУмер, DBCommon.ManagerProcedureType)), Guid)
+        cbDeregistered.Visible = _managerProcedureId = CType(DBCommon.GetGuid(CType(DBCommon.ManagerProcedureType.DeceasedDebtor, DBCommon.ManagerProcedureType)), Guid)
 
         Try
             cbSecurityLevels.DataSource = DBCommon.SecurityLevelNames
@@ -248,7 +248,7 @@ Partial Public Class DebtorForm
 
 
             'если он умер, то делаем видимыми элементы с информацией о смерти, в противном случае - нет 
-            If _managerProcedureId = DBCommon.GetGuid(CType(DBCommon.ManagerProcedureType.ДолжникФизическоеЛицоУмер, DBCommon.ManagerProcedureType)) Then
+            If _managerProcedureId = DBCommon.GetGuid(CType(DBCommon.ManagerProcedureType.DeceasedDebtor, DBCommon.ManagerProcedureType)) Then
                 pnlPhysicalStatus.Visible = False
                 pnlDeceasedInfo.Visible = True
             Else
@@ -465,7 +465,7 @@ Partial Public Class DebtorForm
             End If
 
             ' A deceased debtor has no receiving-payments tab.
-            If DBCommon.GetProcedureType(_managerProcedureId, Nothing) = DBCommon.ManagerProcedureType.ДолжникФизическоеЛицоУмер Then
+            If DBCommon.GetProcedureType(_managerProcedureId, Nothing) = DBCommon.ManagerProcedureType.DeceasedDebtor Then
                 tabProps.TabPages.Remove(tabReceivingPayments)
             End If
         Else 'ЕСЛИ ЮРЛИЦО, ТО УДАЛЯЕМ ВКЛАДКИ

@@ -395,7 +395,7 @@ Partial Public Class DebtorForm
 
         If cbDeregistered.Checked AndAlso _debtorDataSet.Deptor.Any Then
             ' Only the DebtorsAsPhysical_Edit procedure sends the deregistration statistic.
-            If _managerProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtorsAsPhysical_Edit) Then
+            If _managerProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                 ' The statistic goes only when the checkbox differs from _flagThird. Combined with
                 ' the outer check, that means the box is checked now and _flagThird is False.
                 ' Saving again with the box still checked sends nothing.

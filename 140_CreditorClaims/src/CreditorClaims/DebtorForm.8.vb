@@ -231,7 +231,7 @@ Partial Public Class DebtorForm
 
         Dim paymentInfo As String
 
-        If _managerProcedureId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedCitizen) Then
+        If _managerProcedureId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor) Then
             paymentInfo = BuildDeathText()
         Else
             paymentInfo = BuildStatusText()

@@ -175,7 +175,7 @@ Public Class DepositInfoForm
         Dim DocId As Guid = New Guid("{0000297A-0000-0000-0000-000000000000}")
         ' ManagerProcedureType103_13 uses the first document id; every other procedure type uses
         ' the second.
-        If Not Me._documentTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedureType103_13)) Then DocId = New Guid("{00002931-0000-0000-0000-000000000000}")
+        If Not Me._documentTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then DocId = New Guid("{00002931-0000-0000-0000-000000000000}")
 
         ' ActionDocument(0) below requires at least one row here.
         Dim addition As ActionDocumentDS = ActionDocumentBO.GetByDocumentAndProcedure(Me._documentTypeId, DocId)

@@ -125,8 +125,8 @@ Module EnvelopeBuilder
             Optional ByVal DeptorInfo As OBVEVO.Data.DeptorDS.DeptorRow = Nothing)
         Dim messager As OBVEVO.Data.ManagerDS.ManagerRow = OBVEVO.Data.BO.ManagerBO.GetById(operatorID).Manager(0)
 
-        If managerProcedureType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ВнешнийУправляющий) _
-        OrElse managerProcedureType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.КонкурсныйУправляющий) _
+        If managerProcedureType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagementNew) _
+        OrElse managerProcedureType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) _
         Then
             data.FromName = BuildFromName(operatorID, managerProcedureType, DeptorInfo,
                 OBVEVO.Domain.Declension.Padezh.ИменительныйПадеж)

@@ -99,7 +99,7 @@ Namespace CreditorClaims
 
             ' The last argument is True only for the BANKROT_FL procedure type; the types are
             ' compared by their GUIDs.
-            Dim IsProcedureStartEqualsManagerAssign As Boolean = CheckProi(ProcedureStart, ManagerAssign, BeginFoundationCourt, AssignFoundationCourt, BeginFoundationType, AssignFoundtaionType, ProcedureStartResolute, ManagerAssignResolute, DBCommon.GetGuid(DBCommon.GetProcedureType(ProcedureInfo.procedure_id, Nothing)).Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BANKROT_FL)))
+            Dim IsProcedureStartEqualsManagerAssign As Boolean = CheckProi(ProcedureStart, ManagerAssign, BeginFoundationCourt, AssignFoundationCourt, BeginFoundationType, AssignFoundtaionType, ProcedureStartResolute, ManagerAssignResolute, DBCommon.GetGuid(DBCommon.GetProcedureType(ProcedureInfo.procedure_id, Nothing)).Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)))
 
             Dim ManName As String = String.Empty
             Dim ManINN As String = String.Empty

@@ -77,7 +77,7 @@ Partial Public Class ManagerProcedureForm
 
             ' Conversion to an RI retail sale is done entirely by MoveRItoUD and returns early, so
             ' accounts, folders, requirements and EFRSB dates below are not touched.
-            If _procedureState = 3 AndAlso CanMove AndAlso GetProcedureType(_newProcedureTypeId) = ManagerProcedureType.RIretailSale Then
+            If _procedureState = 3 AndAlso CanMove AndAlso GetProcedureType(_newProcedureTypeId) = ManagerProcedureType.DeceasedDebtor Then
                 Dim moveProcedureId As Guid = Guid.Empty
 
                 Dim mover As New MoveRItoUD(DB.g_Connection)
@@ -104,7 +104,7 @@ Partial Public Class ManagerProcedureForm
                     ' when MoveProcedure throws.
                     RemoveHandler mover.RIFolderMoveFail, AddressOf ShowWarning
                 End Try
-            ElseIf _procedureState = 3 AndAlso CanMove AndAlso GetProcedureType(_newProcedureTypeId) = ManagerProcedureType.RDretailSale Then
+            ElseIf _procedureState = 3 AndAlso CanMove AndAlso GetProcedureType(_newProcedureTypeId) = ManagerProcedureType.DebtRestructuring Then
 
                 FillManagerProcedureRow(row)
 

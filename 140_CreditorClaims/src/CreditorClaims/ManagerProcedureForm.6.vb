@@ -62,7 +62,7 @@ Partial Public Class ManagerProcedureForm
         DBCommon.SetDbValue(ueInfoText, "assigned_manager_date", _generalTab.ManagerAssingFoundation.DocDate, DBCommon.DBTypeEnum.Date)
 
         'Если выбрана процедура БФЛ, то сохраняем информацию по ПРИЗНАНИЮ ФИЗ ЛИЦА УМЕРШИМ
-        If ueInfoText.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Deceased) Then
+        If ueInfoText.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
             DBCommon.SetDbValue(ueInfoText, "deceased_foundation", CStr(CInt(_generalTab.DeceasedFoundation.FoundationType)), DBCommon.DBTypeEnum.SmallInt)
             DBCommon.SetDbValue(ueInfoText, "deceased_resolution_date", _generalTab.DeceasedFoundation.ResoluteDate, DBCommon.DBTypeEnum.Date)
             DBCommon.SetDbValue(ueInfoText, "deceased_foundation_date", _generalTab.DeceasedFoundation.DocDate, DBCommon.DBTypeEnum.Date)
@@ -169,7 +169,7 @@ Partial Public Class ManagerProcedureForm
         Try
             ' Only claims-registration cases that have a publication date trigger the
             ' first-meeting check.
-            If Not ueInfoText.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.RegistrationClaims) _
+            If Not ueInfoText.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) _
                 OrElse ueInfoText.Ispublication_dateNull Then
                 Return
             End If
@@ -257,8 +257,8 @@ Partial Public Class ManagerProcedureForm
 
     Private Sub CreateCurrentRequirements(manprocrow As ManagerProcedureDS.ManagerProcedureRow)
         ' Liquidation and ConsilationMortera cases never get automatic fee entries.
-        If manprocrow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Liquidation) _
-            OrElse manprocrow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ConsilationMortera) Then
+        If manprocrow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew) _
+            OrElse manprocrow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor) Then
             Return
         End If
 

@@ -348,14 +348,14 @@ Partial Public Class ManagerProcedureForm
         ' commitment is set only for the listed parent procedure types. Any other parent, or no
         ' parent, leaves it unset.
         If Not managerProc.Isparent_idNull Then
-            If (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankruptcy) OrElse managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProceedingReneval)) Then
+            If (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) OrElse managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) Then
                 cr_row.commitment = "Вознаграждение конкурсного управляющего"
-            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Monitoring)) Then
+            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) Then
                 cr_row.commitment = "Вознаграждение временного управляющего"
-            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProtectiveMeasures) OrElse
-                        managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProtectiveRenewal)) Then
+            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                        managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
                 cr_row.commitment = "Вознаграждение финансового управляющего"
-            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRecovery)) Then
+            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
                 cr_row.commitment = "Вознаграждение внешнего управляющего"
             End If
         End If

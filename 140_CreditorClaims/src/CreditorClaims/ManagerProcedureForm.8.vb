@@ -105,7 +105,7 @@ Namespace CreditorClaims
                 ' This branch does not call ManagerProcedureBO.Move. It rewrites the loaded row to
                 ' the Observation type and fills the tabs from the move data. Every other pair of
                 ' types goes through Move below.
-                If (procDataForMove.CurrentProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PhysDebtMeasures) AndAlso procDataForMove.NewProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)) Then
+                If (procDataForMove.CurrentProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) AndAlso procDataForMove.NewProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
                     ' _procedureId and procedure_id hold the procedure type id, which is why they
                     ' are compared with ManagerProcedureType guids.
                     _procedureId = procDataForMove.NewProcedureType.TypeId
@@ -129,9 +129,9 @@ Namespace CreditorClaims
                     Dim deptorRw As DeptorDS.DeptorRow = deptorDs.Deptor(0)
                     ' In this branch _procedureId was just set to Observation, so this check
                     ' always passes.
-                    If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PhysDebtMeasures) OrElse
-                   _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation) OrElse
-                   _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.LawExp) Then
+                    If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+                   _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                   _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                         If String.IsNullOrEmpty(deptorRw.last_name) OrElse String.IsNullOrEmpty(deptorRw.first_name) OrElse
                            String.IsNullOrEmpty(deptorRw.middle_name) Then
                             Dim regex As New System.Text.RegularExpressions.Regex("\s")
@@ -168,16 +168,16 @@ Namespace CreditorClaims
                     ' The list of measures is kept only when moving from PhysDebtMeasures to
                     ' LawExp; any other pair of types clears it, because either negated test is
                     ' enough.
-                    If (Not OriginalDeptorId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PhysDebtMeasures) OrElse
-                    Not _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.LawExp)) Then
+                    If (Not OriginalDeptorId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+                    Not _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)) Then
                         _measures.Clear()
                     End If
 
                     Dim ds As DeptorDS = BO.DeptorBO.GetById(_deptorId)
                     Dim row As DeptorDS.DeptorRow = ds.Deptor(0)
-                    If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PhysDebtMeasures) OrElse
-                       _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation) OrElse
-                       _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.LawExp) Then
+                    If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+                       _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                       _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                         If String.IsNullOrEmpty(row.last_name) OrElse String.IsNullOrEmpty(row.first_name) OrElse
                            String.IsNullOrEmpty(row.middle_name) Then
                             Dim regex As New System.Text.RegularExpressions.Regex("\s")
@@ -199,7 +199,7 @@ Namespace CreditorClaims
 
                 ' This runs after both branches. The debtor is read again so that the name update
                 ' above is included before the JSON is rewritten with deceased set.
-                If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.LawExp) Then
+                If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                     Dim ds As DeptorDS = BO.DeptorBO.GetById(_deptorId)
                     Dim row As DeptorDS.DeptorRow = ds.Deptor(0)
 
@@ -382,8 +382,8 @@ Namespace CreditorClaims
 
                 Dim isFoundationNew = BO.DeptorBO.IsBuilder(_deptorId, Nothing)
 
-                If Not _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement) AndAlso
-                    Not _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Supervision) Then
+                If Not _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) AndAlso
+                    Not _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) Then
                     If Not procModel.Ispublication_dateNull Then
 
                         Dim regDate = procModel.publication_date

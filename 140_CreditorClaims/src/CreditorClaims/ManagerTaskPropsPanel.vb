@@ -807,16 +807,16 @@ Namespace CreditorClaims
                     ' For type 11 the wording depends on the procedure type. tpnaBnkt and tpupBnkt
                     ' get fixed texts; any other procedure gets a generic sentence with the sender
                     ' name in the genitive.
-                    If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.tpnaBnkt) Then
+                    If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) Then
                         reportString = "Направлено уведомление органам управления должника об ограничениях и обязанностях должника в ходе наблюдения в соответствии со ст. 64 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ, а также запрошены сведения об имеющемся имуществе должника."
-                    ElseIf procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.tpupBnkt) Then
+                    ElseIf procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
                         reportString = "Направлен запрос руководителю должника с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу бухгалтерской и иной документации должника, печатей, штампов, материальных и иных ценностей конкурсному управляющему на основании абз. 2 п. 2 ст. 126 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ."
 
                     Else
                         reportString = String.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", StringUtils.GetTextToPadezh(senderName, Padezh.Genitive))
                     End If
                 Case 13
-                    If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.tpfuBnkt) Then
+                    If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
                         reportString = "Направлен запрос должнику с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу финансовому управляющему всех имеющихся банковских карт, ценных бумаг, товарно-материальных и иных ценностей."
                     End If
                 Case Else
@@ -1232,9 +1232,9 @@ Namespace CreditorClaims
                 Select Case currentTask.Тип.Второстепенный
                     Case "О_введении_процедуры"
                         OBVEVO.Interop.Elrolor.PostElrolorMessage(manprocRow.manager_id, manprocRow.procedure_id, manprocRow.deptor_id, Nothing, elrolorClassName)
-                        If manprocRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.tpupBnkt) Then
+                        If manprocRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
                             CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssEditCourtBankKU, Nothing)
-                        ElseIf manprocRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.tpfuBnkt) Then
+                        ElseIf manprocRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
                             CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssEditCourtBankFU, Nothing)
                         End If
                     Case "О_собрании_кредиторов"

@@ -191,20 +191,20 @@ Namespace CreditorClaims
             Dim ManProcType = OBVEVO.Data.DBCommon.GetProcedureType(Me._procedureId, Nothing)
             Dim textInfo As String = String.Empty
             Select Case ManProcType
-                Case OBVEVO.Data.DBCommon.ManagerProcedureType.SimpleDebtorProcedure, OBVEVO.Data.DBCommon.ManagerProcedureType.LegalEntityBankruptcyMC
+                Case OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings
                     textInfo = "КП"
-                Case OBVEVO.Data.DBCommon.ManagerProcedureType.SimpleDebtorNegotiation,
-                     OBVEVO.Data.DBCommon.ManagerProcedureType.LegalEntityBankruptcyNegotiationFCA
+                Case OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew,
+                     OBVEVO.Data.DBCommon.ManagerProcedureType.Observation
                     textInfo = "Н"
-                Case OBVEVO.Data.DBCommon.ManagerProcedureType.SimpleDebtorBankruptcy, OBVEVO.Data.DBCommon.ManagerProcedureType.LegalEntityBankruptcyLCA
+                Case OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtorNew, OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtor
                     textInfo = "ОД"
-                Case OBVEVO.Data.DBCommon.ManagerProcedureType.FinancialOrgBankruptcyCO, OBVEVO.Data.DBCommon.ManagerProcedureType.LegalEntityBankruptcyCO
+                Case OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagementNew, OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagement
                     textInfo = "ВУ"
-                Case OBVEVO.Data.DBCommon.ManagerProcedureType.FinOrgBankruptcyRehabilitation
+                Case OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring
                     textInfo = "РД"
-                Case OBVEVO.Data.DBCommon.ManagerProcedureType.FinOrgBankruptcyInvasion
+                Case OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization
                     textInfo = "РИ"
-                Case OBVEVO.Data.DBCommon.ManagerProcedureType.FinOrgBankruptcyLiquidating
+                Case OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor
                     textInfo = "УД"
             End Select
             Return textInfo

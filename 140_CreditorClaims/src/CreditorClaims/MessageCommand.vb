@@ -352,7 +352,7 @@ Namespace CreditorClaims
 
             ' Notices for this procedure type are not formed here. The user gets an info alert and
             ' is sent to the meetings section.
-            If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.МБУИП) Then
+            If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                 OBVEVO.Common.Alert.Info(Nothing, "Формирование уведомлений из данного раздела находится в стадии разработки." & vbCrLf & "Перейдите в раздел Собрания, чтобы подготовить уведомления.")
                 Exit Sub
             End If
@@ -368,22 +368,22 @@ Namespace CreditorClaims
                 parentProcedureId = managerProcedure.p_parent_id
             End If
             Select Case parentProcedureId
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.КДСРО), DBCommon.GetGuid(DBCommon.ManagerProcedureType.СД)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
                     templateId = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.SroCreditors)
 
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Наблюдение), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ДопНаблюдение)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
                     templateId = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyNabludCreditor)
 
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Реструктуризация), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ДопРеструктуризация)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                     templateId = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyRestructCreditor)
 
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Банкротство), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ДопБанкротство)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                     templateId = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyBankrotCreditor)
 
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Внешнее_управление)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                     templateId = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyVneshCreditor)
 
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.УИП), DBCommon.GetGuid(DBCommon.ManagerProcedureType.МБУИП)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization), DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                     templateId = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyUippCreditor)
 
             End Select

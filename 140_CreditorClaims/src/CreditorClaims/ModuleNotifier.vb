@@ -177,7 +177,7 @@ Public Class ModuleNotifier
     Private Sub SetPersonType(ByVal debtor As valvinia.mod.Должник, ByVal procedureType As DBCommon.ManagerProcedureType)
         ' Only the Consist, SudConsistOne and SudConsistTwo procedure types mark the debtor as a
         ' legal entity; every other type marks a natural person.
-        If procedureType = DBCommon.ManagerProcedureType.Consist OrElse procedureType = DBCommon.ManagerProcedureType.SudConsistOne OrElse procedureType = DBCommon.ManagerProcedureType.SudConsistTwo Then
+        If procedureType = DBCommon.ManagerProcedureType.DebtRestructuring OrElse procedureType = DBCommon.ManagerProcedureType.PropertyRealization OrElse procedureType = DBCommon.ManagerProcedureType.DeceasedDebtor Then
             debtor.тип_лица = valvinia.mod.Тип_лица.Юр
         Else
             debtor.тип_лица = valvinia.mod.Тип_лица.Физ
@@ -187,15 +187,15 @@ Public Class ModuleNotifier
     Private Sub SetProcedureType(ByVal procedure As valvinia.mod.Процедура, ByVal procedureType As DBCommon.ManagerProcedureType)
         ' Procedure types not listed here leave тип_процедуры unset.
         Select Case procedureType
-            Case DBCommon.ManagerProcedureType.Conciliation, DBCommon.ManagerProcedureType.RealizePledgedProperty
+            Case DBCommon.ManagerProcedureType.Observation, DBCommon.ManagerProcedureType.ObservationNew
                 procedure.тип_процедуры = valvinia.mod.Тип_процедуры.Наблюдение
-            Case DBCommon.ManagerProcedureType.Deal, DBCommon.ManagerProcedureType.SuspendReorganizationAndCreditorDemands, DBCommon.ManagerProcedureType.ExternalManage, DBCommon.ManagerProcedureType.TerminateExternalManage
+            Case DBCommon.ManagerProcedureType.AbsentDebtor, DBCommon.ManagerProcedureType.AbsentDebtorNew, DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
                 procedure.тип_процедуры = valvinia.mod.Тип_процедуры.ВнешнееУправления
-            Case DBCommon.ManagerProcedureType.SimplePropertyGuild, DBCommon.ManagerProcedureType.SellProperty
+            Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings
                 procedure.тип_процедуры = valvinia.mod.Тип_процедуры.Реализация
-            Case DBCommon.ManagerProcedureType.Consist
+            Case DBCommon.ManagerProcedureType.DebtRestructuring
                 procedure.тип_процедуры = valvinia.mod.Тип_процедуры.Ликвидируемый
-            Case DBCommon.ManagerProcedureType.SudConsistOne, DBCommon.ManagerProcedureType.SudConsistTwo
+            Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor
                 procedure.тип_процедуры = valvinia.mod.Тип_процедуры.СудП
         End Select
     End Sub

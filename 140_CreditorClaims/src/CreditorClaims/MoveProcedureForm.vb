@@ -123,13 +123,13 @@ Public Class MoveProcedureForm
     Private Sub SendMoveProcedureStatistics()
         Dim isProcedureRI =
                     Me.MoveProcedureData.CurrentProcedureType.TypeId =
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.InProduction)
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
         Dim isProcedureFZ =
                     Me.MoveProcedureData.CurrentProcedureType.TypeId =
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankRuptcy)
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
         Dim isNewProcedureRD =
                     Me.MoveProcedureData.NewProcedureType.TypeId =
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.Restructing)
+                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
         If isProcedureRI AndAlso isNewProcedureRD Then
             DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty,
                                                      DMStatisticSections.UD_FromIsNewRD)

@@ -216,7 +216,7 @@ Namespace CreditorClaims
         ''' </summary>
         Public Function IsManagerProcedureOfType() As Boolean
             Dim manProcRow As ManagerProcedureDS = BO.ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
-            If manProcRow.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.SanationStatus)) OrElse manProcRow.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.SanationStatus)) Then
+            If manProcRow.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) OrElse manProcRow.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
                 Return True
             Else
                 Return False

@@ -145,13 +145,13 @@ Public Class ProcedureInfrastructure
             ' The commitment wording follows the parent procedure type. Any type not listed gets
             ' the same wording as SbstCase. It is left unset when the procedure has no parent.
             Select Case procedure.parent_id
-                Case GetGuid(ManagerProcedureType.TemporaryAbsence)
+                Case GetGuid(ManagerProcedureType.ObservationNew)
                     commitment = "Вознаграждение временного управляющего"
-                Case GetGuid(ManagerProcedureType.SbstCase), GetGuid(ManagerProcedureType.Monitoring)
+                Case GetGuid(ManagerProcedureType.CompetitiveProceedingsNew), GetGuid(ManagerProcedureType.AbsentDebtorNew)
                     commitment = "Вознаграждение конкурсного управляющего"
-                Case GetGuid(ManagerProcedureType.SbstCaseInvestor), GetGuid(ManagerProcedureType.SbstCaseInvestorAdditional)
+                Case GetGuid(ManagerProcedureType.DebtRestructuring), GetGuid(ManagerProcedureType.PropertyRealization)
                     commitment = "Вознаграждение финансового управляющего"
-                Case GetGuid(ManagerProcedureType.Sanation)
+                Case GetGuid(ManagerProcedureType.ExternalManagementNew)
                     commitment = "Вознаграждение внешнего управляющего"
                 Case Else
                     commitment = "Вознаграждение конкурсного управляющего"
@@ -327,7 +327,7 @@ Public Class ProcedureFinishForm
     Public Function IsProcedureWithFedresursButton() As Boolean Implements Interfaces.IProcedureRegisterFinishExternal.IsProcedureWithFedresursButton
         ' The Fedresurs button is offered only for the procedure types listed here.
         Select Case g_procedureId
-            Case GetGuid(ManagerProcedureType.Observation), GetGuid(ManagerProcedureType.Bankruptcy), GetGuid(ManagerProcedureType.SbstCaseInvestorAdditional), GetGuid(ManagerProcedureType.SbstCaseInvestor), GetGuid(ManagerProcedureType.Liquidation)
+            Case GetGuid(ManagerProcedureType.CompetitiveProceedingsNew), GetGuid(ManagerProcedureType.AbsentDebtorNew), GetGuid(ManagerProcedureType.PropertyRealization), GetGuid(ManagerProcedureType.DebtRestructuring), GetGuid(ManagerProcedureType.DeceasedDebtor)
                 Return True
             Case Else
                 Return False

@@ -458,9 +458,9 @@ Public Class ProcedureRegistrar
     Private Sub SaveProcedure(ByRef cpi As CourtProcedureInfo)
         Dim repository As New ProcedureRegisterBO(DB.g_Connection, cpi.ManagerId)
         Dim ubft() As Guid = {
-        DBCommon.GetGuid(DBCommon.ManagerProcedureType.StabenProcedure),
-        DBCommon.GetGuid(DBCommon.ManagerProcedureType.LegalEntityBankruptcy),
-        DBCommon.GetGuid(DBCommon.ManagerProcedureType.ImpossibleBankruptcy)}
+        DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization),
+        DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor),
+        DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)}
 
         ' IsPhysical is set from the procedure type alone and overrides any value entered on the
         ' form.
@@ -476,7 +476,7 @@ Public Class ProcedureRegistrar
 
         ' The deregistered-debtor statistic is sent only for this type and in addition to the
         ' general one.
-        If cpi.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ImpossibleBankruptcy) Then
+        If cpi.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
             SendStatisticToManDM(cpi, Interop.Datamart.DMStatisticSections.sentKMFindBankrToManDMAlternative)
             If cpi.Debtor.Deregistred Then
                 SendStatisticToManDM(cpi, Interop.Datamart.DMStatisticSections.sentKMFindDeRegBankrToManDM)

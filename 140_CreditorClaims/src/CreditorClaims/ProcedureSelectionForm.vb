@@ -794,12 +794,12 @@ Namespace CreditorClaims
                 If descriptionFromProcedure.ProcedureType = Guid.Empty Then
                     If Not String.IsNullOrEmpty(selectedProcedure.Inn) Then
                         If selectedProcedure.Inn.Length = 12 Then
-                            descriptionFromProcedure.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.IP)
+                            descriptionFromProcedure.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                         Else
-                            descriptionFromProcedure.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CD_F1)
+                            descriptionFromProcedure.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                         End If
                     Else
-                        descriptionFromProcedure.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CD_F1)
+                        descriptionFromProcedure.ProcedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                     End If
                 End If
                 ' The order date is today, as a short date string in the current culture.
@@ -835,9 +835,9 @@ Namespace CreditorClaims
                 descriptionFromProcedure.Debtor.Snils = Nothing
 
                 Dim bankrotProcedureType() As Guid = _
-                        {DBCommon.GetGuid(DBCommon.ManagerProcedureType.IP_Doc), _
-                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.IP), _
-                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.IP_Deal)}
+                        {DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring), _
+                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization), _
+                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)}
                 ' Only the three IP types mark the debtor as a physical person. A procedure
                 ' inferred from a 12-character INN therefore ends up physical.
                 descriptionFromProcedure.Debtor.IsPhysical = bankrotProcedureType.Contains(descriptionFromProcedure.ProcedureType)
@@ -938,9 +938,9 @@ Namespace CreditorClaims
         Private Function GetProcedureCost(procedureType As Guid) As String
             ' Values: ES gives 45000, IP and IP_Doc give 25000, and every other type, IP_Deal
             ' included, gives 30000.
-            If procedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ES) Then
+            If procedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) Then
                 Return "45000"
-            ElseIf procedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.IP) OrElse procedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.IP_Doc) Then
+            ElseIf procedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse procedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
                 Return "25000"
             Else
                 Return "30000"

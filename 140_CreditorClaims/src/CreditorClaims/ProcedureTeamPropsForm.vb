@@ -154,9 +154,9 @@ Public Class ProcedureTeamPropsForm
         Dim drManProc = BO.ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
         Dim parent_proc_id As Guid = drManProc.procedure_id
         If Not drManProc.Isp_parent_idNull Then parent_proc_id = drManProc.p_parent_id
-        isMonthlyPayment = parent_proc_id.Equals(DBCommon.GetGuid(ManagerProcedureType.BankruptcyPublic)) _
-        OrElse parent_proc_id.Equals(DBCommon.GetGuid(ManagerProcedureType.ProceduresByMaterialDebtisADebtorSel)) _
-        OrElse parent_proc_id.Equals(DBCommon.GetGuid(ManagerProcedureType.ProceduresByMaterialDebtisFLPerson))
+        isMonthlyPayment = parent_proc_id.Equals(DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedingsNew)) _
+        OrElse parent_proc_id.Equals(DBCommon.GetGuid(ManagerProcedureType.ObservationNew)) _
+        OrElse parent_proc_id.Equals(DBCommon.GetGuid(ManagerProcedureType.ExternalManagementNew))
         '---
         Text = Text & Space(1) & Chr(151) & Space(1)
         If IsNew Then

@@ -57,28 +57,28 @@ Public Class PropertyMeasureForm
 
     Private Sub InitializeComponent(ByVal procedureTypeID As Guid)
         Select Case procedureTypeID
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.RealizationOfProperty), DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRehabilitation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                 Me.comboBoxVidMeasure.Items.AddRange(_claimChoices)
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.SimplififedFRec), DBCommon.GetGuid(DBCommon.ManagerProcedureType.IPRec)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization), DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                 Me.comboBoxVidMeasure.Items.AddRange(_trusteeChoices)
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyAC), DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyAuction)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)
                 Me.comboBoxVidMeasure.Items.AddRange(_debtorActionChoices)
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PersonBankruptcy)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                 Me.comboBoxVidMeasure.Items.AddRange(_transactionChoices)
-            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.GettingProperty), DBCommon.GetGuid(DBCommon.ManagerProcedureType.GettingСreditorDocuments)
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor)
                 Me.comboBoxVidMeasure.Items.AddRange(_refusalChoices)
             Case Else
                 Dim procedureType As Guid = DBCommon.GetProcedureTypeID(procedureTypeID)
                 Select Case procedureType
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.RealizationOfProperty), DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRehabilitation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                         Me.comboBoxVidMeasure.Items.AddRange(_claimChoices)
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.SimplififedFRec), DBCommon.GetGuid(DBCommon.ManagerProcedureType.IPRec)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization), DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                         Me.comboBoxVidMeasure.Items.AddRange(_trusteeChoices)
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyAC)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                         Me.comboBoxVidMeasure.Items.AddRange(_debtorActionChoices)
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PersonBankruptcy)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                         Me.comboBoxVidMeasure.Items.AddRange(_transactionChoices)
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.GettingProperty), DBCommon.GetGuid(DBCommon.ManagerProcedureType.GettingСreditorDocuments)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor)
                         Me.comboBoxVidMeasure.Items.AddRange(_refusalChoices)
                 End Select
         End Select

@@ -216,9 +216,9 @@ Public Class RecipientTextBuilder
 
         ' For these procedure types, the manager title is followed by the debtor's name in the
         ' genitive case.
-        If _procType = DBCommon.ManagerProcedureType.Restructuring OrElse _procType = DBCommon.ManagerProcedureType.FinancialRecovery OrElse _
-            _procType = DBCommon.ManagerProcedureType.ExternalManagement OrElse _procType = DBCommon.ManagerProcedureType.PropertySale OrElse _
-            _procType = DBCommon.ManagerProcedureType.Receivership OrElse _procType = DBCommon.ManagerProcedureType.DeceasedEstate Then
+        If _procType = DBCommon.ManagerProcedureType.DebtRestructuring OrElse _procType = DBCommon.ManagerProcedureType.AbsentDebtorNew OrElse _
+            _procType = DBCommon.ManagerProcedureType.ExternalManagementNew OrElse _procType = DBCommon.ManagerProcedureType.PropertyRealization OrElse _
+            _procType = DBCommon.ManagerProcedureType.CompetitiveProceedingsNew OrElse _procType = DBCommon.ManagerProcedureType.DeceasedDebtor Then
             text = text & DebtorName(True) & LineBreak
         End If
 

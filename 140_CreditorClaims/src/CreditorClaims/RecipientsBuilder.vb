@@ -49,7 +49,7 @@ Namespace CreditorClaims
         ''' <summary>
         ''' For these procedure types CanShowDocument returns False for every document id.
         ''' </summary>
-        Public Shared ReadOnly RestrictedProcedureTypeIds As IEnumerable(Of Guid) = New Guid() {DBCommon.GetGuid(DBCommon.ManagerProcedureType.m_Subsidiary), DBCommon.GetGuid(DBCommon.ManagerProcedureType.m_DocumentLifeExtension), DBCommon.GetGuid(DBCommon.ManagerProcedureType.m_ArbitrationProcessStatistic), DBCommon.GetGuid(DBCommon.ManagerProcedureType.m_EfrsbBulkException), DBCommon.GetGuid(DBCommon.ManagerProcedureType.m_EfrsbLicense), DBCommon.GetGuid(DBCommon.ManagerProcedureType.m_SubsidiaryCancel)}
+        Public Shared ReadOnly RestrictedProcedureTypeIds As IEnumerable(Of Guid) = New Guid() {DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)}
 
 #End Region 'Константы/поля
 

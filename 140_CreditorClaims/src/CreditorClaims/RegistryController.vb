@@ -10,8 +10,8 @@ Namespace CreditorClaims
 	''' to be set.
 	''' </summary>
 	Public Shared Function IsPhysicalProcedure() As Boolean
-		Dim restructuringId As System.Guid = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PhysicalRestructuring)
-		Dim realizationId As System.Guid = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PhysicalRealization)
+		Dim restructuringId As System.Guid = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)
+		Dim realizationId As System.Guid = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization)
 
 
 		Dim procedureId As System.Guid = RegistryCurControllerInstance.AMAState.ProcedureID

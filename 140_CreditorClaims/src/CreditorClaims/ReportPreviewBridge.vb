@@ -618,9 +618,9 @@ Namespace CreditorClaims
             ' The procedure id is compared against the GUIDs for РД and УД. There is no default
             ' case.
             Select Case procedureId
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.РД)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                     result = Document_ReportApproveRD
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.УД)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                     result = Document_ReportApproveUD
             End Select
             Return result

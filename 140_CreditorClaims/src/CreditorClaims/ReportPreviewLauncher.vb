@@ -73,9 +73,9 @@ Public Class ReportPreviewLauncher
         ga.SendAction("Превью отчета (главная форма).", "Click", "Превью отчета (главная форма).")
         ' Only the realization and observation report types send statistics. Any other type sends
         ' none.
-        If reportType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.RealizationProcedure) Then
+        If reportType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization) Then
             CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.dmRealizationCurrentClaims, Nothing)
-        ElseIf reportType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationProcedure) Then
+        ElseIf reportType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew) Then
             CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.dmObservationCurrentClaims, Nothing)
         End If
 
@@ -117,7 +117,7 @@ Public Class ReportPreviewLauncher
         ga.SendAction("Превью отчета (главная форма).", "Click", "Превью отчета (главная форма).")
 
         ' Unlike the standard preview, only the realization type sends statistics here.
-        If reportType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.RealizationProcedure) Then
+        If reportType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization) Then
             CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.dmRealizationCurrentClaims, Nothing)
         End If
 

@@ -85,8 +85,8 @@ Public Class SectionCatalog
 
         ' The three manager procedure types, and physical-person procedures found by
         ' ProcedureForPhysical, get the ordering that puts the personal item list first.
-        If IsMassaProcedure(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Bankrupt),
-         OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Debtor), OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Crisis), _
+        If IsMassaProcedure(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew),
+         OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtorNew), OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization), _
          procedureId) = True Then
             Me.MassaSection = New AMASection("Конкурсная масса", "MassaSection", "p_massa.png")
             Me.MassaSection.Images = New SectionImages("Massa")

@@ -107,9 +107,9 @@ Public Class SoldItemPanel
         Else
             Dim procedureType As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(procedureId, Nothing)
             Select Case procedureType
-                Case DBCommon.ManagerProcedureType.CreditManagerDictionary, _
-                     DBCommon.ManagerProcedureType.CreditManagerDepositWin, _
-                     DBCommon.ManagerProcedureType.CreditManagerPlaceEnrollment
+                Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, _
+                     DBCommon.ManagerProcedureType.AbsentDebtorNew, _
+                     DBCommon.ManagerProcedureType.PropertyRealization
                     Return True
                 Case Else
                     Return False

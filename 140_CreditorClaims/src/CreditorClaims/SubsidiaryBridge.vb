@@ -38,17 +38,17 @@ Public Class SubsidiaryBridge : Implements ISubsidiaryBridge
 
         ' The checks run in this order, and the first match wins. Each one matches on the
         ' procedure itself or on its parent. If none matches, type stays Guid.Empty.
-        If procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.СубсидиарнаяОтветственность)) _
-                                Or procedure_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.СубсидиарнаяОтветственность)) Then
+        If procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) _
+                                Or procedure_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) Then
             type = New Guid("{00000537-0000-0000-0000-000000000000}")
-        ElseIf procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) _
-                                Or procedure_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) Then
+        ElseIf procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) _
+                                Or procedure_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) Then
             type = New Guid("{000003F2-0000-0000-0000-000000000000}")
-        ElseIf procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Оздоровление)) _
-                                Or procedure_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Оздоровление)) Then
+        ElseIf procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) _
+                                Or procedure_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) Then
             type = New Guid("{00000520-0000-0000-0000-000000000000}")
-        ElseIf procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Банкротство)) _
-                                Or procedure_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Банкротство)) Then
+        ElseIf procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) _
+                                Or procedure_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
             type = New Guid("{000004C0-0000-0000-0000-000000000000}")
         End If
 

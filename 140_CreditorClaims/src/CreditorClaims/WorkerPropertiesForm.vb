@@ -287,8 +287,8 @@ Public Class WorkerPropertiesForm
                         mprowMngPr = mpdsMngPr.ManagerProcedure(0)
                         ' Statistics are sent only for these four procedure types. Nothing is sent
                         ' when there is no procedure ID or it finds no row.
-                        If New Guid() {DBCommon.GetGuid(ManagerProcedureType.Nablud), DBCommon.GetGuid(ManagerProcedureType.Rasprod), _
-                            DBCommon.GetGuid(ManagerProcedureType.Ved), DBCommon.GetGuid(ManagerProcedureType.Konk)}.Contains(mprowMngPr.procedure_id) Then
+                        If New Guid() {DBCommon.GetGuid(ManagerProcedureType.ObservationNew), DBCommon.GetGuid(ManagerProcedureType.AbsentDebtorNew), _
+                            DBCommon.GetGuid(ManagerProcedureType.ExternalManagementNew), DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedingsNew)}.Contains(mprowMngPr.procedure_id) Then
                             CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.am_worker, Nothing)
                         End If
                     End If

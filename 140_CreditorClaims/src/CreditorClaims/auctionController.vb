@@ -245,7 +245,7 @@ Public Class AuctionController : Inherits GridViewBase
 
         'Проверка вида ПА, если это процедура публикации и создается положение публикации, то вывести сообщение
         '10     Опубликование объявления
-        If OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(procId).ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.MNPTPublication)) Then
+        If OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(procId).ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
             If documentTitle.Equals("Положение о торгах") Then
                 Alert.Info(Nothing, "Документ не предусматривает публикацию сообщения о торгах в газете «Коммерсантъ». При необходимости внесите в раздел 9 Положения соответствующую информацию")
             End If

@@ -190,10 +190,10 @@ Public Class WorkerListForm
         If Not proc.ManagerProcedure(0).Isprocedure_idNull Then
             Dim procId = proc.ManagerProcedure(0).procedure_id
             Dim defaultTypes = {
-                DBCommon.GetGuid(DBCommon.ManagerProcedureType.MonitoringProcedure),
-                DBCommon.GetGuid(DBCommon.ManagerProcedureType.SaveProcedure),
-                DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement),
-                DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorSatisfaction)}
+                DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew),
+                DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew),
+                DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew),
+                DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)}
             menuGenerateRequest.Visible = defaultTypes.Contains(procId)
         End If
     End Sub
@@ -555,10 +555,10 @@ Public Class WorkerListForm
                 Dim procDs As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(m_State.ManProcID)
                 If procDs.ManagerProcedure.Count > 0 Then
                     Dim managerProcedureRow As ManagerProcedureDS.ManagerProcedureRow = procDs.ManagerProcedure(0)
-                    If New Guid() {DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompletionPreparation),
-                                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorSatisfaction),
-                                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.TradeProcedure),
-                                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.SaveProcedure)}.Contains(managerProcedureRow.procedure_id) Then
+                    If New Guid() {DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings),
+                                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew),
+                                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor),
+                                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)}.Contains(managerProcedureRow.procedure_id) Then
                         DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.WorkersImportFromExcel, Nothing)
                     End If
                 End If

@@ -130,8 +130,8 @@ Partial Public Class FinanalysisPropsForm
         Dim dcdocd As Guid = OBVEVO.Data.BO.ManagerProcedureBO.DefineParentId(_procedureId)
         ' The Results tab stays only for procedures whose parent type is Observation or
         ' CompetitiveProceedings.
-        If (dcdocd <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)) _
-                AndAlso (dcdocd <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)) _
+        If (dcdocd <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) _
+                AndAlso (dcdocd <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)) _
                     AndAlso TabControl1.Contains(tabResults) Then
             TabControl1.Controls.Remove(tabResults)
         End If

@@ -123,7 +123,7 @@ Public Class FinanalizPropertiesForm
 
         ' The results tab stays only for the two procedure types named here. The Contains check
         ' makes a repeated call harmless.
-        If Not (procDefinationId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProcedureRTOKryzisRukovoditelja) OrElse procDefinationId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProcedureRTOSanacia)) Then
+        If Not (procDefinationId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) OrElse procDefinationId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)) Then
             If TabControl1.Contains(Me.tabResults) Then
                 TabControl1.Controls.Remove(Me.tabResults)
             End If

@@ -133,15 +133,15 @@ Public Class RequestDescriptionBuilder
 
             ' Either id may match. The TrusteeManagement wording is checked first, so it wins if
             ' one id matches it and the other matches BankruptcyProcedure.
-            If Me._managerCase = DBCommon.GetGuid(ManagerProcedureType.TrusteeManagement) OrElse
-               Me._managerProcedure = DBCommon.GetGuid(ManagerProcedureType.TrusteeManagement) Then
+            If Me._managerCase = DBCommon.GetGuid(ManagerProcedureType.ObservationNew) OrElse
+               Me._managerProcedure = DBCommon.GetGuid(ManagerProcedureType.ObservationNew) Then
                result = "Направлено уведомление органам управления должника об ограничениях и " &
                         "обязанностях должника в ходе наблюдения в соответствии " &
                         "со ст. 64 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. " &
                         "№ 127-ФЗ, а также запрошены сведения об имеющемся имуществе должника."
 
-            ElseIf Me._managerCase = DBCommon.GetGuid(ManagerProcedureType.BankruptcyProcedure) OrElse
-                  Me._managerProcedure = DBCommon.GetGuid(ManagerProcedureType.BankruptcyProcedure) Then
+            ElseIf Me._managerCase = DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedingsNew) OrElse
+                  Me._managerProcedure = DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedingsNew) Then
                result = "Направлен запрос руководителю должника с требованием предоставить сведения об " &
                         "имеющемся имуществе должника и обеспечить передачу бухгалтерской и " &
                         "иной документации должника, печатей, штампов, материальных и " &
@@ -159,8 +159,8 @@ Public Class RequestDescriptionBuilder
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_SendRequestToDebtor ' Запрос должнику
             ' The longer demand, which names cards and securities, is used only when either id is
             ' ReorganizatonProcedure.
-            If Me._managerCase = DBCommon.GetGuid(ManagerProcedureType.ReorganizatonProcedure) OrElse
-               Me._managerProcedure = DBCommon.GetGuid(ManagerProcedureType.ReorganizatonProcedure) Then
+            If Me._managerCase = DBCommon.GetGuid(ManagerProcedureType.PropertyRealization) OrElse
+               Me._managerProcedure = DBCommon.GetGuid(ManagerProcedureType.PropertyRealization) Then
                Return "Направлен запрос должнику с требованием предоставить сведения об имеющемся имуществе " &
                       "должника и обеспечить передачу финансовому управляющему всех имеющихся банковских карт, " &
                       "ценных бумаг, товарно-материальных и иных ценностей."

@@ -175,15 +175,15 @@ Partial Public Class MainToolbar
                     Dim procType As Guid = DirectCast(Me.Procedures.State.CurrentProcedure, ProcedureItem).ProcedureID
 
                     ' A new procedure type gets the report menu only if it is added to this list.
-                    If (procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.NonMatchingInterestsRegistry) AndAlso
-                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimRegistry) AndAlso
-                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorClaimRegistryForRussianFederation) AndAlso
-                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.CollateralCreditorClaimRegistry) AndAlso
-                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorFinClaimRegistry) AndAlso
-                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinCreditorClaimRegistryForBKI) AndAlso
-                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.DepositorClaimRegistryBKI) AndAlso
-                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.CreditorMeeting) AndAlso
-                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.EmptyProcedure)) Then
+                    If (procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) AndAlso
+                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation) AndAlso
+                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) AndAlso
+                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) AndAlso
+                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) AndAlso
+                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew) AndAlso
+                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement) AndAlso
+                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) AndAlso
+                        procType <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)) Then
                         Me.ucManagerReportMenu.Visibility = Windows.Visibility.Hidden
                     Else
                         Me.ucManagerReportMenu.Visibility = Windows.Visibility.Visible

@@ -171,9 +171,9 @@ Namespace OBVEVO.UI
         ''' </summary>
         Public ReadOnly Property IsOrganization() As Boolean
             Get
-                Return _procedureID <> Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.Inspection) AndAlso
-                       _procedureID <> Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.BalansingSoglashenie) AndAlso
-                       _procedureID <> Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.FasticalMeasures)
+                Return _procedureID <> Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.DebtRestructuring) AndAlso
+                       _procedureID <> Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.DeceasedDebtor) AndAlso
+                       _procedureID <> Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.PropertyRealization)
             End Get
         End Property
 

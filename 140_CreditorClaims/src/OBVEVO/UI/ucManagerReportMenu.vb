@@ -67,19 +67,19 @@ Public Class UCManagerReportMenu
         ' currently open.
         Dim procType As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(AMAState.ProcedureID, Nothing)
         Select Case procType
-            Case DBCommon.ManagerProcedureType.RaskritieImushestva
+            Case DBCommon.ManagerProcedureType.PropertyRealization
                 SetMenuItemsForRI()
-            Case DBCommon.ManagerProcedureType.RealizacziaImushestva
+            Case DBCommon.ManagerProcedureType.DebtRestructuring
                 SetMenuItemsForRD()
-            Case DBCommon.ManagerProcedureType.KreditorPlan
+            Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew
                 SetMenuItemsForKP()
-            Case DBCommon.ManagerProcedureType.Nabludeniie
+            Case DBCommon.ManagerProcedureType.ObservationNew
                 SetMenuItemsForN()
-            Case DBCommon.ManagerProcedureType.OsvobojdieniieOtDolgov
+            Case DBCommon.ManagerProcedureType.AbsentDebtorNew
                 SetMenuItemsForODN()
-            Case DBCommon.ManagerProcedureType.UpravleniieDolgnikom
+            Case DBCommon.ManagerProcedureType.DeceasedDebtor
                 SetMenuItemsForUD()
-            Case DBCommon.ManagerProcedureType.VnieshniieUpravliaiushie
+            Case DBCommon.ManagerProcedureType.ExternalManagementNew
                 SetMenuItemsForVU()
         End Select
     End Sub
@@ -210,9 +210,9 @@ Public Class UCManagerReportMenu
 
         Dim procType As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(AMAState.ProcedureID, Nothing)
         ' The form offers collecting the master document only for internal or external management.
-        Dim showCollectMasterDoc As Boolean = (procType.Equals(DBCommon.ManagerProcedureType.VnutrenniieUpravliaushie) OrElse
+        Dim showCollectMasterDoc As Boolean = (procType.Equals(DBCommon.ManagerProcedureType.ExternalManagement) OrElse
                                                procType.Equals(
-                                                   DBCommon.ManagerProcedureType.VnieshniieUpravliaiushie))
+                                                   DBCommon.ManagerProcedureType.ExternalManagementNew))
 
         Using form = New FinReportDocGenForm(AMAState.ManProcId, WorkspaceState.CurrentUser.Id, showCollectMasterDoc)
 
