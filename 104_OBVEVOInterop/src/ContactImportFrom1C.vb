@@ -198,7 +198,7 @@ Namespace OBVEVO.Interop
                         End If
 
                         'Тип контакта
-                        contactRow.type_id = GetGuid(ContactType.Organizations)
+                        contactRow.type_id = GetGuid(ContactType.Company)
 
                         'Телефон
                         If (Phone.Trim <> [String].Empty) Then
@@ -298,12 +298,12 @@ Namespace OBVEVO.Interop
                         IsCreateContact = False
                     End If
 
-                    Dim fTypeContact = GetGuid(ContactType.LawEntity)
+                    Dim fTypeContact = GetGuid(ContactType.Company)
 
                     ' Enum value 1 selects a physical entity. A matching name prefix below can
                     ' also switch the type, but nothing switches it back.
                     If oTypeInn.Number = 1 Then
-                        fTypeContact = GetGuid(ContactType.PhysicalEntity)
+                        fTypeContact = GetGuid(ContactType.Person)
                     End If
 
                     ' Matches the ПБОЮЛ, ЧП, Ч.П., ИП and И.П. prefixes, each followed by a space
@@ -311,13 +311,13 @@ Namespace OBVEVO.Interop
                     ' name, not only at its start.
                     Dim rgPhys As New Regex("([Пп][Бб][Оо][Юю][Лл][ ])|([Чч][Пп][ ])|([Чч][\.][Пп][\.]([ ]|[\.]))|([Ии][Пп][ ])|([Ии][\.][Пп][\.]([ ]|[\.]))")
                     If rgPhys.Match(Name).Success Then
-                        fTypeContact = GetGuid(ContactType.PhysicalEntity)
+                        fTypeContact = GetGuid(ContactType.Person)
                         Name = rgPhys.Replace(Name, "")
                     End If
                     ' The name is normalized before the duplicate check, so the check compares the
                     ' same form that is stored. Runs of spaces are collapsed and at most three
                     ' words are kept. For example, "ИП A  B C D" becomes "A B C".
-                    If fTypeContact = GetGuid(ContactType.PhysicalEntity) Then
+                    If fTypeContact = GetGuid(ContactType.Person) Then
                         While Name.IndexOf("  ") <> -1
                             Name = Name.Replace("  ", " ")
                         End While
@@ -367,7 +367,7 @@ Namespace OBVEVO.Interop
                         contactRow.type_id = fTypeContact
 
                         'Фамилия контакта
-                        If fTypeContact = GetGuid(ContactType.PhysicalEntity) Then
+                        If fTypeContact = GetGuid(ContactType.Person) Then
                             While Name.IndexOf("  ") <> -1
                                 Name = Name.Replace("  ", " ")
                             End While

@@ -1161,7 +1161,7 @@ namespace OBVEVO.DBUpdate.JsonUpdate
             // separate contacts.
             row.contact_id = Guid.NewGuid ();
             row.lastname = name;
-            row.type_id = DBCommon.GetGuid (DBCommon.ContactType.UnfinishContact);
+            row.type_id = DBCommon.GetGuid (DBCommon.ContactType.Person);
             row.a_address = rdr["address"].ToString();
 
             var passports = GetPassport (rdr["passport"].ToString ());

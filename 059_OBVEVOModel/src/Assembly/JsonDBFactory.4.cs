@@ -112,7 +112,7 @@ namespace OBVEVO.Model.Assembly
                 }
                 // Only contacts of the FIZ_CONTRACT type count as workers. Any other type is
                 // skipped, and it is not recorded in addedIds.
-                if (row.type_id.Equals(DBCommon.GetGuid(DBCommon.ContactType.FIZ_CONTRACT)))
+                if (row.type_id.Equals(DBCommon.GetGuid(DBCommon.ContactType.Person)))
                 {
                     members.Add(ConstructNotifyModel(row, status, true));
                     addedIds.Add(row.contact_id);
@@ -130,7 +130,7 @@ namespace OBVEVO.Model.Assembly
                 // already listed under another status keeps that status.
                 if (!notifyMembers.Any(x => x.id == current.contact_id))
                 {
-                    if (current.type_id.Equals(DBCommon.GetGuid(DBCommon.ContactType.FIZ_CONTRACT)))
+                    if (current.type_id.Equals(DBCommon.GetGuid(DBCommon.ContactType.Person)))
                     {
                         notifyMembers.Add(ConstructNotifyModel(current, status, true));
                     }
@@ -171,7 +171,7 @@ namespace OBVEVO.Model.Assembly
             ContactDS.ContactRow contactRow = ContactBO.NewContactRow(contactDS);
             // The type is set to FIZ_CONTRACT so that the AddWorkersToListForMembers filter picks
             // these new contacts up.
-            contactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.FIZ_CONTRACT);
+            contactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person);
             contactRow.lastname = worker.lastname;
             contactRow.firstname = worker.firstname;
             contactRow.middlename = worker.middlename;
@@ -215,7 +215,7 @@ namespace OBVEVO.Model.Assembly
             {
                 if (!creditorMembers.Any(x => x.id == row.contact_id))
                 {
-                    if (row.type_id.Equals(DBCommon.GetGuid(DBCommon.ContactType.FIZ_CONTRACT)))
+                    if (row.type_id.Equals(DBCommon.GetGuid(DBCommon.ContactType.Person)))
                     {
                         // The last argument is null here, so no extra data is attached to the
                         // worker model.

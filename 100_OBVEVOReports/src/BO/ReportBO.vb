@@ -1568,7 +1568,7 @@ Namespace BO
           End If
 
           ' The creditor type depends only on whether type_id is the natural-person contact type.
-          If Contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Face) Then
+          If Contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
             AppendChildNode(xmlDoc, root, "type", "Кредитор — физическое лицо")
           Else
             AppendChildNode(xmlDoc, root, "type", "Кредитор — организация")

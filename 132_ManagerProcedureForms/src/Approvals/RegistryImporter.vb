@@ -172,7 +172,7 @@ Public Class RegistryImporter
             Dim ds As New ContactDS
             Dim rowContact As ContactDS.ContactRow = ds.Contact.NewContactRow()
             rowContact.contact_id = buildingInfo.ContactId
-            rowContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Creditor)
+            rowContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
             Dim IsGenderDetected = False, IsGenderSetToMale = False, IsGenderSetToFemale = False
 
             Dim r As New Text.RegularExpressions.Regex("\s")

@@ -104,7 +104,7 @@ Public Class ContactList
             ' For banks, firstname holds the BIK and middlename the correspondent account.
             ' Firstname is assigned here only for banks.
             If _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) OrElse _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) _
-                OrElse _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.ИндивидуальныйПредприниматель) Then
+                OrElse _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Tax) Then
                 If _row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                     _row.middlename = Contact.bank_korrschet
                     _row.firstname = Contact.bank_bik

@@ -27,17 +27,17 @@ Public Class ContactTypeList
         Select Case contactType
             Case DBCommon.ContactType.Other
                 Analytics.SearchInAnalytics = True
-            Case DBCommon.ContactType.ИндивидуальныйПредприниматель
+            Case DBCommon.ContactType.Tax
                 Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Предприятие.ToString
                 Analytics.SearchInAnalytics = True
             Case DBCommon.ContactType.Bank
                 Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Банк.ToString
                 Analytics.SearchInAnalytics = True
 
-            Case DBCommon.ContactType.Государство
+            Case DBCommon.ContactType.Commissioner
                 Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.ГосударственныйОрган.ToString
                 Analytics.SearchInAnalytics = True
-            Case DBCommon.ContactType.ОрганизацияСтороннегоОРГАНИЗАТОРА
+            Case DBCommon.ContactType.SelfRegulatoryOrganization
                 Analytics.SearchInAnalytics = True
         End Select
 

@@ -279,7 +279,7 @@ Namespace ManagerProcedureForms
                               dr.a_address2)
                 ' Contacts created by this lookup are always typed as Creditor, whatever the
                 ' caller passes in.
-                dr.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Creditor)
+                dr.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company)
                 ds.Contact.AddContactRow(dr)
                 ' The record is written before the dialog is shown, because ContactDialog is
                 ' opened with dr.contact_id and works on the stored contact. Cancelling therefore
@@ -421,9 +421,9 @@ Namespace ManagerProcedureForms
                 ' For Bail, Guarantee and CreditorHead contacts both lastname and firstname are
                 ' required, and a missing one forces the confirmation dialog. Other types need
                 ' only lastname.
-                If dr.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Bail) OrElse _
-                    dr.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Guarantee) OrElse _
-                     dr.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.CreditorHead) Then
+                If dr.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Person) OrElse _
+                    dr.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Tax) OrElse _
+                     dr.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.SelfRegulatoryOrganization) Then
 
                     If String.IsNullOrEmpty(dr.lastname) OrElse String.IsNullOrEmpty(dr.firstname) Then
                         reditorClaim = True

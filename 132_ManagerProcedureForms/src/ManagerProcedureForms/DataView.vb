@@ -171,7 +171,7 @@ Namespace ManagerProcedureForms
                           OrgDeptor.post_index2, OrgDeptor.region2, OrgDeptor.city2, OrgDeptor.a_address2)
 
         ' Contacts created here are always typed OrgDeptor, whatever the analytics record holds.
-        OrgDeptor.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.OrgDeptor)
+        OrgDeptor.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company)
         OrgDeptorDs.Contact.AddContactRow(OrgDeptor)
         ' The contact is saved and journaled before any editor opens, because ContactDialog is
         ' given the contact_id of an already stored contact. Cancelling that dialog therefore

@@ -153,7 +153,7 @@ Namespace ManagerProcedureForms
                 End If
                 row.lastname = title
                 row.ContactFullName = title
-                If row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) OrElse row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) OrElse row.type_id = DBCommon.GetGuid(DBCommon.ContactType.IndividualEntrepreneur) Then
+                If row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) OrElse row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) OrElse row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Tax) Then
                     If row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                         row.middlename = contact.bank_korrschet
                         row.firstname = contact.bank_bik

@@ -356,7 +356,7 @@ Module EnvelopeBuilder
       Dim result As New GALRIRIX.PrintEnvelope.Data
       ' Only contact persons are declined into the dative. Other contact types print shortname, or
       ' lastname when shortname is empty, unchanged.
-      If MailOut.type_id = DBCommon.GetGuid(DBCommon.ContactType.ContactPerson) Then
+      If MailOut.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
          Dim name = MailOut.lastname & " " & MailOut.firstname & " " & MailOut.middlename
          result.ToName = AddFIOIfExist(name)
       Else

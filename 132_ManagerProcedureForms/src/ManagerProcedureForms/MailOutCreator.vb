@@ -36,7 +36,7 @@ Public Class MailOutCreator
         ' A failure for one recipient is logged and the loop goes on. Failures outside the loop
         ' are rethrown, wrapping the original exception.
         Try
-            _officialContacts = ContactBO.GetByTypeId(DBCommon.GetGuid(DBCommon.ContactType.ДолжностноеЛицо))
+            _officialContacts = ContactBO.GetByTypeId(DBCommon.GetGuid(DBCommon.ContactType.Tax))
             Dim manProcRow = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
             Dim index_mail_number As String = manProcRow.mask_mail_out
             Dim deptorrow = DeptorBO.GetById(manProcRow.deptor_id).Deptor(0)

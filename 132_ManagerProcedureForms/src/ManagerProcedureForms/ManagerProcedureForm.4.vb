@@ -328,7 +328,7 @@ Namespace ManagerProcedureForms
 
             Dim newRow As ContactDS.ContactRow = contacts.Contact.NewContactRow
             newRow.contact_id = Guid.NewGuid
-            newRow.type_id = GetGuid(DBCommon.ContactType.oMainOrg)
+            newRow.type_id = GetGuid(DBCommon.ContactType.Bank)
             newRow.bank_bik = contact.BIK
             newRow.lastname = contact.Title
             ' The correspondent account is stored in the middlename field.

@@ -1142,7 +1142,7 @@ Partial Public Class ProcedureSelectForm
     ''' <returns></returns>
     Private Function fp_GetContactFromProcedure(courtName As String) As ContactDS.ContactRow
         Dim contactList As ContactDS = ContactBO.GetContactByNameByType(courtName,
-                                                                        ContactType.Arbitrazhnyj_sud)
+                                                                        ContactType.Court)
         If contactList IsNot Nothing AndAlso contactList.Contact.Count > 0 Then
             Return contactList.Contact(0)
         End If
@@ -1150,7 +1150,7 @@ Partial Public Class ProcedureSelectForm
         'Если суд сокращенно 'АС ...' приводим его в форму 'Арбитражный суд ...' попробуем найти и его
         If courtName.Contains("АС") Then
             contactList = ContactBO.GetContactByNameByType(courtName.Replace("АС", "Арбитражный суд"),
-                                                           ContactType.Arbitrazhnyj_sud)
+                                                           ContactType.Court)
             If contactList IsNot Nothing AndAlso contactList.Contact.Count > 0 Then
                 Return contactList.Contact(0)
             End If

@@ -77,7 +77,7 @@ Namespace ManagerProcedureForms
 
     Public Function EdiReceiver(Optional contactId As Guid? = Nothing) As PaymentReceiver Implements IReceivingPaymentsBridge.EdiReceiver
       ' Without an id, a new contact of the GroupCredit type is created. Cancel returns Nothing.
-      Dim dialog As ContactDialog = If(contactId.HasValue, New ContactDialog(contactId.Value), New ContactDialog(DBCommon.ContactType.GroupCredit))
+      Dim dialog As ContactDialog = If(contactId.HasValue, New ContactDialog(contactId.Value), New ContactDialog(DBCommon.ContactType.Person))
 
       If (dialog.ShowDialog(_ownerWindow) = DialogResult.OK) Then
         Return DebtorAccountHelper.ConstructPaymentReceiver(dialog.ContactCache.Contact.FirstOrDefault)

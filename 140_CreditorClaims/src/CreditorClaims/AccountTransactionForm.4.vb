@@ -407,7 +407,7 @@ Partial Public Class AccountTransactionForm
             row.a_address2 = postRussia.addressf
             row.region2 = postRussia.region
 
-            row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Entrepreneur)
+            row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
 
             bestDs.Contact.AddContactRow(row)
             _contactId = row.contact_id
@@ -455,7 +455,7 @@ Partial Public Class AccountTransactionForm
       postContact.city = postRussia.city
       postContact.city2 = postRussia.city
 
-      postContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Entrepreneur)
+      postContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
 
       bases.Contact.AddContactRow(postContact)
 

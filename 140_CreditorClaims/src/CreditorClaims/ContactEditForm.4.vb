@@ -426,7 +426,7 @@ Partial Public Class ContactEditForm
 
             ' For types other than RF whose INN is not 12 characters long, the web history type is
             ' the default.
-            If ContactCache.Contact(0).type_id <> GetGuid(ContactType.RF) AndAlso inn.Length <> 12 AndAlso inn.Length <> 12 Then
+            If ContactCache.Contact(0).type_id <> GetGuid(ContactType.Person) AndAlso inn.Length <> 12 AndAlso inn.Length <> 12 Then
                 defaultType = "AnalyticsRequestHistoryWEB"
             End If
 

@@ -143,7 +143,7 @@ Partial Public Class ContactEditForm
     ''' <summary>
     ''' Defaults to Debtor until another type is chosen.
     ''' </summary>
-    Protected _contactType As ContactType = ContactType.Debtor
+    Protected _contactType As ContactType = ContactType.Person
 
     Protected CloneBindings As Boolean = False
     ''' <summary>

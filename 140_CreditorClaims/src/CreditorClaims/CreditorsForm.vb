@@ -261,7 +261,7 @@ Public Class ProcedureCreditorsGrid : Inherits ContactFilterBase
             ' the caller's value.
             If String.IsNullOrEmpty(row.lastname) Then eEfrsbSetting = True
             ExtractAddresses(contactData, row.post_index, row.region1, row.city, row.a_address, row.post_index2, row.region2, row.city2, row.a_address2)
-            row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.КредиторРегистр)
+            row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Company)
 
             ds.Contact.AddContactRow(row)
             ' The record is saved and logged first, so the dialog gets the id of a stored contact.
@@ -369,7 +369,7 @@ Public Class RepresentativeCreditorsGrid : Inherits ContactFilterBase
             ' firstname from contactData, so the outcome depends on what NewContactRow puts in
             ' that field.
             If row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Person) OrElse
-                row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.КДолжникуАрбитражныйУправляющий) OrElse
+                row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Tax) OrElse
                 row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.SelfRegulatoryOrganization) Then
                 If String.IsNullOrEmpty(row.lastname) OrElse String.IsNullOrEmpty(row.firstname) Then eEfrsbSetting = True
             Else

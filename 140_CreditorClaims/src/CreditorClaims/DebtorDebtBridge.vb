@@ -164,7 +164,7 @@ Namespace CreditorClaims
                 row.region2 = info.region
                 row.a_address = info.address
                 row.a_address2 = info.addressf
-                row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Enterprise)
+                row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company)
                 Dim Name As String
                 ' The short title is preferred, with the full title as fallback. It becomes both
                 ' lastname and ContactFullName.
@@ -175,7 +175,7 @@ Namespace CreditorClaims
                 End If
                 row.lastname = Name
                 row.ContactFullName = Name
-                If row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.FOMSCompany) OrElse row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Bank) OrElse row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Union) Then
+                If row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Person) OrElse row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Bank) OrElse row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Tax) Then
                     If row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Bank) Then
                         row.middlename = info.bank_korrschet
                         row.firstname = info.bank_bik

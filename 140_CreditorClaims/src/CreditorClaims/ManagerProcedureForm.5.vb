@@ -408,7 +408,7 @@ Partial Public Class ManagerProcedureForm
         ' Если контакт не найден, то добавляем его в базу данных
         Dim newContact As ContactDS.ContactRow = contacts.Contact.NewContactRow()
         newContact.contact_id = Guid.NewGuid()
-        newContact.type_id = GetGuid(ContactType.Physical)
+        newContact.type_id = GetGuid(ContactType.Bank)
         newContact.bank_bik = contact.BIK
         newContact.lastname = contact.Title
         ' The correspondent account is stored in middlename.

@@ -286,7 +286,7 @@ Namespace CreditorClaims
                 ' For these types a first name is required too. For a bank, firstname holds
                 ' bank_bik and middlename holds bank_korrschet, so a bank without bank_bik also
                 ' forces the review form.
-                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Арбитражный_управляющий) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.РеестродержательСД) Then
+                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Tax) Then
                     If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                         ContactRow.middlename = digest.bank_korrschet
                         ContactRow.firstname = digest.bank_bik
@@ -355,18 +355,18 @@ Namespace CreditorClaims
             ' Types not listed keep the directory search settings the base class sets. Регистратор
             ' and Конкурсный_кредитор search without a category.
             Select Case [type]
-                Case Is = DBCommon.ContactType.Регистратор
+                Case Is = DBCommon.ContactType.Other
                     MyBase.Analytics.SearchInAnalytics = True
-                Case Is = DBCommon.ContactType.РеестродержательСД
+                Case Is = DBCommon.ContactType.Tax
                     MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Регистраторы.ToString
                     MyBase.Analytics.SearchInAnalytics = True
                 Case Is = DBCommon.ContactType.Bank
                     MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Банки.ToString
                     MyBase.Analytics.SearchInAnalytics = True
-                Case Is = DBCommon.ContactType.Временный_управляющий
+                Case Is = DBCommon.ContactType.Commissioner
                     MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.АУ.ToString
                     MyBase.Analytics.SearchInAnalytics = True
-                Case Is = DBCommon.ContactType.Конкурсный_кредитор
+                Case Is = DBCommon.ContactType.SelfRegulatoryOrganization
                     MyBase.Analytics.SearchInAnalytics = True
             End Select
 
@@ -430,7 +430,7 @@ Namespace CreditorClaims
                 ContactRow.lastname = lastname
                 ContactRow.ContactFullName = lastname
                 ' РеестродержательСД is not in this check, so here it needs only a last name.
-                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Арбитражный_управляющий) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
+                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                     If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                         ContactRow.middlename = digest.bank_korrschet
                         ContactRow.firstname = digest.bank_bik

@@ -180,7 +180,7 @@ Namespace CreditorClaims
                                   draft_test.post_index2, draft_test.region2, draft_test.city2, draft_test.a_address2)
                 ' Marks the new contact as a creditor; CreditOrganizationsList sets the bank type
                 ' instead.
-                draft_test.type_id = DBCommon.GetGuid(DBCommon.ContactType.Сreditor)
+                draft_test.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
                 creditorDs.Contact.AddContactRow(draft_test)
                 ' The row is stored before the edit dialog opens, because the dialog is given this
                 ' row's contact_id.

@@ -906,7 +906,7 @@ Public Class MailOutForm
                         Else
                             Dim contDS = BO.ContactBO.GetById(mailInRow.contact_id, Nothing)
                             If contDS.Contact.Count > 0 Then
-                                If contDS.Contact(0).type_id = DBCommon.GetGuid(DBCommon.ContactType.Government) Then
+                                If contDS.Contact(0).type_id = DBCommon.GetGuid(DBCommon.ContactType.Tax) Then
                                     stringReportComponent = FormatReportStringDeclined(documentName, senderName)
                                 Else
                                     stringReportComponent = FormatReportStringFrom(documentName, senderName)

@@ -20,7 +20,7 @@ namespace App.DebtorContacts
       OBVEVO.Data.ContactDS dataset = new OBVEVO.Data.ContactDS();
       var row = dataset.Contact.NewContactRow();
       row.contact_id = Guid.NewGuid();
-      row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.DebtorContact);
+      row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Person);
       row.ContactFullName = debtorInfo.FullName;
       row.lastname = string.IsNullOrEmpty(debtorInfo.LastName) ? "" : debtorInfo.LastName;
       row.firstname = string.IsNullOrEmpty(debtorInfo.FirstName) ? "" : debtorInfo.FirstName;

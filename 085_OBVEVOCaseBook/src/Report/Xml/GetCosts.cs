@@ -52,7 +52,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                         {
                             // The payer is looked up by name. Without a payer the recipient's name
                             // and tax number stay null, but the expense is still listed.
-                            ContactDS contactDS = !rowAccount.IspayerNull() ? ContactBO.GetContactByNameByType(rowAccount.payer, ContactType.Contragent) : null;
+                            ContactDS contactDS = !rowAccount.IspayerNull() ? ContactBO.GetContactByNameByType(rowAccount.payer, ContactType.Company) : null;
                             string nameContact = null, inn = null;
 
                             if (contactDS != null)
@@ -101,7 +101,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                 // expense. They are never merged into a shared group.
                 if (rowAccount.transaction_type == 2 && rowAccount.IscategoryNull())
                 {
-                    ContactDS contactDS = !rowAccount.IspayerNull() ? ContactBO.GetContactByNameByType(rowAccount.payer, ContactType.Contragent) : null;
+                    ContactDS contactDS = !rowAccount.IspayerNull() ? ContactBO.GetContactByNameByType(rowAccount.payer, ContactType.Company) : null;
                     string nameContact = null, inn = null; Расход cost;
 
                     if (contactDS != null)
@@ -171,7 +171,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                        {
                            // The contact lookup runs before the confirmation check, so it also
                            // runs for rows that are then skipped.
-                           ContactDS contactDS = !rowAccount.IspayerNull() ? ContactBO.GetContactByNameByType(rowAccount.payer, ContactType.Contragent) : null;
+                           ContactDS contactDS = !rowAccount.IspayerNull() ? ContactBO.GetContactByNameByType(rowAccount.payer, ContactType.Company) : null;
                            string nameContact = null, inn = null;
 
                            if (contactDS != null)
@@ -215,7 +215,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                }
                if (rowAccount.transaction_type == 2 && rowAccount.IscategoryNull())
                {
-                   ContactDS contactDS = !rowAccount.IspayerNull() ? ContactBO.GetContactByNameByType(rowAccount.payer, ContactType.Contragent) : null;
+                   ContactDS contactDS = !rowAccount.IspayerNull() ? ContactBO.GetContactByNameByType(rowAccount.payer, ContactType.Company) : null;
                    string nameContact = null, inn = null; 
 
                    if (contactDS != null)

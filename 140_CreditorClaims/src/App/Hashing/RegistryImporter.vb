@@ -185,7 +185,7 @@ Public Class RegistryImporter
 
             Dim contact As ContactDS.ContactRow = contactData.Contact.NewContactRow
             contact.contact_id = info.ContactId
-            contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Creditor)
+            contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
 
             Dim genderFound As Boolean = False
             Dim isMale As Boolean, isFemale As Boolean

@@ -301,14 +301,14 @@ namespace OBVEVO.DataExchange.CourtMessages
         private string GetCourtAddressWithRoomNumber(string courtName)
         {
             // получение арбитражного суда
-            ContactDS contactDS = ContactBO.GetContactByNameByType(courtName, ContactType.Арбитражный_суд);
+            ContactDS contactDS = ContactBO.GetContactByNameByType(courtName, ContactType.Court);
 
             // If the court is not found by its short name, the lookup is retried with every "АС"
             // replaced by "Арбитражный Суд". The match is case-sensitive.
             if (contactDS == null && courtName.Contains("АС"))
             {
                 string fullCourtName = courtName.Replace("АС", "Арбитражный Суд");
-                contactDS = ContactBO.GetContactByNameByType(fullCourtName, ContactType.Арбитражный_суд);
+                contactDS = ContactBO.GetContactByNameByType(fullCourtName, ContactType.Court);
             }
 
             string address = string.Empty;

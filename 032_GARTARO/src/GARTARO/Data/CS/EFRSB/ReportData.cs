@@ -400,7 +400,7 @@ namespace GARTARO.Data.CS.EFRSB
             // All creditor-type contacts are loaded once and used only to flag second-queue claims
             // held by people.
             List<ContactDS.ContactRow> creditorsPhysical = ContactBO.GetByTypeId(
-                    DBCommon.GetGuid(DBCommon.ContactType.Creditor)).Contact.ToList();
+                    DBCommon.GetGuid(DBCommon.ContactType.Person)).Contact.ToList();
             foreach (CreditorClaimRow claim in claims)
             {
                 CreditorClaimInfo info = new CreditorClaimInfo();

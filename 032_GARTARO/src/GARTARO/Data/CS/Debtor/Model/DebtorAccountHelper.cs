@@ -119,7 +119,7 @@ namespace GARTARO.Data.CS.Debtor.Model
             ContactDS.ContactRow newContact = contactDS.Contact.NewContactRow();
 
             newContact.contact_id = Guid.NewGuid();
-            newContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.INCOMECORGSTATE);
+            newContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank);
             // Bank contacts keep the BIK in firstname, the name in lastname and the correspondent
             // account in middlename. The readers below rely on this mapping.
             newContact.firstname = debtorAccount.Bik;
@@ -184,7 +184,7 @@ namespace GARTARO.Data.CS.Debtor.Model
             Guid bankContactId = Guid.NewGuid();
 
             newContact.contact_id = bankContactId;
-            newContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.INCOMECORGSTATE);
+            newContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank);
             newContact.firstname = bank.BIK;
             newContact.lastname = bank.Name;
             newContact.middlename = bank.CorrespodentAccount;
