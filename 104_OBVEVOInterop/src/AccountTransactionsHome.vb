@@ -65,11 +65,11 @@ Public Class AccountTransactionsHome
                 ' Any other group yields Nothing.
                 Select Case account.account_group
                     Case AccountingGroupsEnum.accCurrTaxUnpayed
-                        deptor_account = GetDeptorAccount(deptor_account_ds, DBCommon.AccountTypeEnum.atCurrTaxUnpayed)
+                        deptor_account = GetDeptorAccount(deptor_account_ds, DBCommon.AccountTypeEnum.Earnest)
                     Case AccountingGroupsEnum.accLoan
-                        deptor_account = GetDeptorAccount(deptor_account_ds, DBCommon.AccountTypeEnum.atLoan)
+                        deptor_account = GetDeptorAccount(deptor_account_ds, DBCommon.AccountTypeEnum.Pledge)
                     Case AccountingGroupsEnum.accBasic
-                        deptor_account = GetDeptorAccount(deptor_account_ds, DBCommon.AccountTypeEnum.atCurrent)
+                        deptor_account = GetDeptorAccount(deptor_account_ds, DBCommon.AccountTypeEnum.Main)
                 End Select
             End If
 

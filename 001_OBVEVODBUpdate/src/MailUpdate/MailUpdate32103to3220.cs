@@ -98,11 +98,11 @@ namespace OBVEVO.DBUpdate.MailUpdate
 
                         // Agreement, Order and Other all update the MailOther table, so a folder
                         // under any of their three tabs can set the flag on the same row.
-                        AddFilesToTabPages(subMailDir, MailTypeEnum.Inc);
-                        AddFilesToTabPages(subMailDir, MailTypeEnum.Out);
-                        AddFilesToTabPages(subMailDir, MailTypeEnum.Agreement);
-                        AddFilesToTabPages(subMailDir, MailTypeEnum.Order);
-                        AddFilesToTabPages(subMailDir, MailTypeEnum.Other);
+                        AddFilesToTabPages(subMailDir, MailTypeEnum.MailIn);
+                        AddFilesToTabPages(subMailDir, MailTypeEnum.MailOut);
+                        AddFilesToTabPages(subMailDir, MailTypeEnum.MailAgreement);
+                        AddFilesToTabPages(subMailDir, MailTypeEnum.MailOrder);
+                        AddFilesToTabPages(subMailDir, MailTypeEnum.MailOther);
                     }
                 }
             }
@@ -145,7 +145,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                                 // The folder name is compared with the Guid's default string form,
                                 // lower case with hyphens, so a folder named in upper case or
                                 // without hyphens finds no row.
-                                case MailTypeEnum.Inc:
+                                case MailTypeEnum.MailIn:
 
                                     #region Добавляем файл из выбранной вкладки
 
@@ -162,7 +162,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                                     #endregion
 
                                     break;
-                                case MailTypeEnum.Out:
+                                case MailTypeEnum.MailOut:
 
                                     #region Добавляем файл из выбранной вкладки
 
@@ -175,9 +175,9 @@ namespace OBVEVO.DBUpdate.MailUpdate
                                     #endregion
 
                                     break;
-                                case MailTypeEnum.Agreement:
-                                case MailTypeEnum.Order:
-                                case MailTypeEnum.Other:
+                                case MailTypeEnum.MailAgreement:
+                                case MailTypeEnum.MailOrder:
+                                case MailTypeEnum.MailOther:
 
                                     #region Добавляем файл из выбранной вкладки
 
@@ -259,15 +259,15 @@ namespace OBVEVO.DBUpdate.MailUpdate
             // gives an empty path, and that tab is skipped.
             switch (mailType)
             {
-                case MailTypeEnum.Inc:
+                case MailTypeEnum.MailIn:
                     return Path.Combine(rootDir, "Входящие");
-                case MailTypeEnum.Out:
+                case MailTypeEnum.MailOut:
                     return Path.Combine(rootDir, "Исходящие");
-                case MailTypeEnum.Agreement:
+                case MailTypeEnum.MailAgreement:
                     return Path.Combine(rootDir, "Договоры");
-                case MailTypeEnum.Order:
+                case MailTypeEnum.MailOrder:
                     return Path.Combine(rootDir, "Приказы");
-                case MailTypeEnum.Other:
+                case MailTypeEnum.MailOther:
                     return Path.Combine(rootDir, "Прочие");
                 default:
                     return string.Empty;

@@ -743,8 +743,8 @@ Namespace OBVEVO.Interop.Controllers
             ' DataTable.Merge matches rows by primary key, so a transaction fetched both by
             ' account and by type is kept once only when the table defines a key.
             accounts.AccountTransaction.Merge(BO.AccountTransactionBO.GetByManprocIdTransactionType2(manProcID, DBCommon.AccountingTypeEnum.Income).AccountTransaction)
-            accounts.AccountTransaction.Merge(BO.AccountTransactionBO.GetByManprocIdTransactionType2(manProcID, DBCommon.AccountingTypeEnum.Expences).AccountTransaction)
-            accounts.AccountTransaction.Merge(BO.AccountTransactionBO.GetByManprocIdTransactionType2(manProcID, DBCommon.AccountingTypeEnum.DebtFinancing).AccountTransaction)
+            accounts.AccountTransaction.Merge(BO.AccountTransactionBO.GetByManprocIdTransactionType2(manProcID, DBCommon.AccountingTypeEnum.Outcome).AccountTransaction)
+            accounts.AccountTransaction.Merge(BO.AccountTransactionBO.GetByManprocIdTransactionType2(manProcID, DBCommon.AccountingTypeEnum.Transfer).AccountTransaction)
             For Each accountTransaction As AccountDS.AccountTransactionRow In accounts.AccountTransaction
                 ' The Fedresurs message number is cleared on every transaction, whatever
                 ' ExportNotes says.
@@ -804,9 +804,9 @@ Namespace OBVEVO.Interop.Controllers
             writer.WriteStartElement("MailOthers")
             ' Only these three kinds of other mail are written, one after another, inside
             ' MailOthers.
-            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.REPORT_CREDITOR_CONTACT).MailOther)
-            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.REPORT_CREDITOR_COMMON).MailOther)
-            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.MANAGER_DEMAND_FOR_INFORMATION).MailOther)
+            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.MailAgreement).MailOther)
+            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.MailOrder).MailOther)
+            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.MailOther).MailOther)
             writer.WriteEndElement()
             writer.Flush()
             writer.WriteEndElement()

@@ -8,13 +8,13 @@ Public Class MoneyOperationFolders
         Dim operationFolderPath As String = OBVEVO.Data.BO.FileStorageBO.CreateMoneyOperationFolder(operationId, Nothing)
 
         Select Case accountingType
-            Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Costs
+            Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Outcome
                 folderPath = System.IO.Path.Combine(operationFolderPath, "Расходы")
 
             Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Income
                 folderPath = System.IO.Path.Combine(operationFolderPath, "Доходы")
 
-            Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Movings
+            Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Transfer
                 folderPath = System.IO.Path.Combine(operationFolderPath, "Переносы")
 
             ' Other types give an empty string, and GetDocumentFolder then fails because

@@ -318,8 +318,8 @@ Partial Public Class AccountTransactionForm
             If _accountData Is Nothing OrElse Not _accountData.AccountTransaction.Any() Then
                 CreateAccountTransactions(Nothing, Nothing)
             End If
-            FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.Незадано, True)
-            FillAccountComboBox(cmbDebtorAccountSource, AccountTypeEnum.Незадано, True)
+            FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.Undefined, True)
+            FillAccountComboBox(cmbDebtorAccountSource, AccountTypeEnum.Undefined, True)
             If Settings.Instance.ASaveLog Then _accountSourceText = "Создана запись "
             ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountSource, _manProcId, AccountingGroupsEnum.None)
             ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountTarget, _manProcId, AccountingGroupsEnum.None)
@@ -463,7 +463,7 @@ Partial Public Class AccountTransactionForm
                         cmbAccountTarget.SelectedIndex = i
                     End If
                 Next
-                FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.Кредитор, True)
+                FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.ClaimsRepayments, True)
                 Dim contactRow = GetOrCreateDeptorContact()
                 If contactRow IsNot Nothing Then _contactId = contactRow.contact_id
                 FillPayerFromContact(contactRow)
@@ -506,7 +506,7 @@ Partial Public Class AccountTransactionForm
             If deptorAccounts IsNot Nothing Then
                 ' Only the first main debtor account is used. Without a bank contact on it, the
                 ' payer and debtor account are left as loaded.
-                Dim mainAccount As DeptorAccountDS.DeptorAccountRow = deptorAccounts.DeptorAccount.Where(Function(accountRow) accountRow.account_type = AccountTypeEnum.Основной).FirstOrDefault()
+                Dim mainAccount As DeptorAccountDS.DeptorAccountRow = deptorAccounts.DeptorAccount.Where(Function(accountRow) accountRow.account_type = AccountTypeEnum.Main).FirstOrDefault()
                 If mainAccount IsNot Nothing AndAlso Not mainAccount.Isaccount_contact_idNull Then
                     Dim bankContact = BO.ContactBO.GetById(mainAccount.account_contact_id, Nothing, Nothing).Contact.FirstOrDefault()
                     If bankContact IsNot Nothing Then

@@ -60,7 +60,7 @@ Partial Public Class AccountTransactionForm
         ' names only one. Expenses, and the case with no procedure row, use the expense text.
         If GetManProcRow IsNot Nothing Then
 
-            If _accountingType = DBCommon.AccountingTypeEnum.income Then
+            If _accountingType = DBCommon.AccountingTypeEnum.Income Then
 
                 Dim ParentId As Guid
                 ParentId = ManagerProcedureBO.DefineParentId(GetManProcRow.procedure_id)
@@ -213,7 +213,7 @@ Partial Public Class AccountTransactionForm
         ' For a saved transfer the two legs share one file folder, keyed by a leg's id rather than
         ' TransactionId. Row 0 is used when its amount is negative (e.g. -500); otherwise row 1 is
         ' used. This relies on the row order in _accountData.
-        If _accountingType = DBCommon.AccountingTypeEnum.transfer AndAlso TransactionId <> Guid.Empty AndAlso _accountData.AccountTransaction.Count > 1 Then
+        If _accountingType = DBCommon.AccountingTypeEnum.Transfer AndAlso TransactionId <> Guid.Empty AndAlso _accountData.AccountTransaction.Count > 1 Then
             If _accountData.AccountTransaction(0).amount < 0 Then
                 filesPath = AttachedFileHelper.GetCurrentFilesPath(_manProcId, _accountData.AccountTransaction(0).transaction_id, _accountingType)
             Else
@@ -403,7 +403,7 @@ Partial Public Class AccountTransactionForm
         _accountData.AccountTransaction.AddAccountTransactionRow(transactionRow)
         ' A transfer gets two identical rows with zero amount that share a fresh merge_id. The
         ' first row stays at index 0, which LoadTransactionData reads.
-        If _accountingType = DBCommon.AccountingTypeEnum.transfer Then
+        If _accountingType = DBCommon.AccountingTypeEnum.Transfer Then
             transactionRow.merge_id = Guid.NewGuid()
             pairedRow = AccountTransactionBO.NewAccountTransactionRow(_accountData)
             pairedRow.account_id = transactionRow.account_id
@@ -441,7 +441,7 @@ Partial Public Class AccountTransactionForm
         End If
         SetPayer(payer, payerInn)
         ' A copy that is not an outcome starts at zero. An outcome copy keeps the source amount.
-        If IsCopy AndAlso _accountingType <> DBCommon.AccountingTypeEnum.outcome Then
+        If IsCopy AndAlso _accountingType <> DBCommon.AccountingTypeEnum.Outcome Then
             tbAmount.Text = Util.FormatCurrency(Decimal.Zero)
         Else
             ' Stored amounts can be negative, as with a transfer leg. The field shows the

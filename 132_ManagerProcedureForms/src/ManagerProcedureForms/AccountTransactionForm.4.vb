@@ -184,10 +184,10 @@ Partial Public Class AccountTransactionForm
 			End If
 
 		Else
-			If _accountingType = AccountingTypeEnum.CasheIn OrElse _accountingType = AccountingTypeEnum.CasheOut Then
+			If _accountingType = AccountingTypeEnum.Income OrElse _accountingType = AccountingTypeEnum.Outcome Then
 
 
-				If _accountingType = AccountingTypeEnum.CasheIn Then
+				If _accountingType = AccountingTypeEnum.Income Then
 					lblCategory.Text = "Источник поступления:"
 					lblPayer.Text = "Плательщик:"
 					lblSubcategory.Text = "Подкатегория:"
@@ -197,7 +197,7 @@ Partial Public Class AccountTransactionForm
 						For i = 0 To cmbAccountTarget.Items.Count - 1
 							If DirectCast(cmbAccountTarget.Items(i), NameIdComboItem).Name.Equals("Основной") Then
 								cmbAccountTarget.SelectedIndex = i
-								FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.OBAL, True)
+								FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.Main, True)
 							End If
 						Next
 					Else
@@ -222,7 +222,7 @@ Partial Public Class AccountTransactionForm
 					End If
 				End If
 
-				If _accountingType = AccountingTypeEnum.CasheOut Then
+				If _accountingType = AccountingTypeEnum.Outcome Then
 					lblCategory.Text = "Вид расходов:"
 					lblSubcategory.Text = "Цель расходов:"
 					lblPayer.Text = "Получатель:"
@@ -299,7 +299,7 @@ Partial Public Class AccountTransactionForm
 								For i = 0 To cmbAccountTarget.Items.Count - 1
 									If DirectCast(cmbAccountTarget.Items(i), NameIdComboItem).Name.Equals("Собственные средства АУ") Then
 										cmbAccountTarget.SelectedIndex = i
-										FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.OCP, True)
+										FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.OwnFunds, True)
 									End If
 								Next
 							End If
@@ -312,7 +312,7 @@ Partial Public Class AccountTransactionForm
 									For i = 0 To cmbAccountTarget.Items.Count - 1
 										If DirectCast(cmbAccountTarget.Items(i), NameIdComboItem).Name.Equals("Собственные средства АУ") Then
 											cmbAccountTarget.SelectedIndex = i
-											FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.OCP, True)
+											FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.OwnFunds, True)
 										End If
 									Next
 								End If
@@ -498,14 +498,14 @@ Partial Public Class AccountTransactionForm
 					If TransactionRow.Isdeptor_account_idNull Then
 						If Not TransactionRow.Isaccount_idNull Then
 							Dim accountRow = AccountBO.GetByIdWithoutOpenTransaction(TransactionRow.account_id, Nothing).Account(0)
-							Dim accountType As AccountTypeEnum = AccountTypeEnum.OCP
+							Dim accountType As AccountTypeEnum = AccountTypeEnum.OwnFunds
 							Select Case accountRow.account_group
 								Case 1
-									accountType = AccountTypeEnum.OBAL
+									accountType = AccountTypeEnum.Main
 								Case 4
-									accountType = AccountTypeEnum.Special
+									accountType = AccountTypeEnum.Earnest
 								Case 3
-									accountType = AccountTypeEnum.Deposit
+									accountType = AccountTypeEnum.Pledge
 							End Select
 							FillAccountComboBox(cmbDebtorAccountTarget, accountType, True)
 						End If
@@ -514,7 +514,7 @@ Partial Public Class AccountTransactionForm
 						' stored account is selected.
 						Dim deptorRow = DeptorAccountBO.GetById(TransactionRow.deptor_account_id, Nothing).DeptorAccount.FirstOrDefault
 						If deptorRow.Isaccount_typeNull Then
-							FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.OCP, True)
+							FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.OwnFunds, True)
 						Else
 							FillAccountComboBox(cmbDebtorAccountTarget, CType(deptorRow.account_type, AccountTypeEnum), True)
 						End If
@@ -535,10 +535,10 @@ Partial Public Class AccountTransactionForm
 		Dim cont As New ValidationContext(ttValidation)
 
 		Select Case _accountingType
-			Case AccountingTypeEnum.CasheIn
+			Case AccountingTypeEnum.Income
 				pvAccountTarget.ControlValidate(cont.ValidateRequired(cmbAccountTarget, -1, False))
 				ValidateAccountCombo(cont, cmbDebtorAccountTarget)
-			Case AccountingTypeEnum.CasheOut
+			Case AccountingTypeEnum.Outcome
 				pvAccountTarget.ControlValidate(cont.ValidateRequired(cmbAccountTarget, -1, False))
 				ValidateAccountCombo(cont, cmbDebtorAccountTarget)
 

@@ -55,7 +55,7 @@ Namespace ManagerProcedureForms
 
             ' Only incomes carry the report flag. Because `And` is used, both sides are evaluated,
             ' and neither side depends on the other.
-            If ((TransactionRow IsNot Nothing) And (_accountingType = DBCommon.AccountingTypeEnum.Приход)) Then
+            If ((TransactionRow IsNot Nothing) And (_accountingType = DBCommon.AccountingTypeEnum.Income)) Then
                 Dim accountID As Guid = DirectCast(cmbAccountTarget.SelectedItem, OBVEVO.DataUtils.NameIdComboItem).ID
 
                 ' The row is shown in the report only when the target account is marked inreport
@@ -140,7 +140,7 @@ Namespace ManagerProcedureForms
             End If
 
             Select Case _accountingType
-                Case DBCommon.AccountingTypeEnum.Приход, DBCommon.AccountingTypeEnum.Расход
+                Case DBCommon.AccountingTypeEnum.Income, DBCommon.AccountingTypeEnum.Outcome
                     If sender Is cmbAccountTarget Then
                         ' The Focused check limits the refill to a user pick. A selection set in
                         ' code leaves the debtor account list as it is.
@@ -149,7 +149,7 @@ Namespace ManagerProcedureForms
                         End If
                     End If
                     UpdateReportFlag()
-                Case DBCommon.AccountingTypeEnum.Перемещение
+                Case DBCommon.AccountingTypeEnum.Transfer
                     If sender Is cmbAccountTarget Then
                         ' For a transfer, each side refills its own debtor account list on every
                         ' change, focused or not.
@@ -301,7 +301,7 @@ Namespace ManagerProcedureForms
 
                 Dim controller As MainController = DirectCast(AMABaseController.Instance, MainController)
                 If IsDocumentTypeRequired Then
-                    If (Not HasBankCard) AndAlso _accountingType = DBCommon.AccountingTypeEnum.Приход Then
+                    If (Not HasBankCard) AndAlso _accountingType = DBCommon.AccountingTypeEnum.Income Then
                         ' Income that is not from a bank card is counted in statistics section C.
                         controller.DoSendStatisticToDatamart(DMStatisticSections.C, _dbTransaction)
                         ' проверяем плательщика средств в случае прихода на то, чтобы он являлся дебитором.
@@ -354,7 +354,7 @@ Namespace ManagerProcedureForms
                                 End If
                             End If
                         End If
-                    ElseIf _accountingType = DBCommon.AccountingTypeEnum.Расход Then
+                    ElseIf _accountingType = DBCommon.AccountingTypeEnum.Outcome Then
                         ' Only one section is sent, checked in this order: hidden claim, required
                         ' claim, cancel mode, prefilled basing, otherwise AL.
                         If _isClaimHidden Then
@@ -446,7 +446,7 @@ Namespace ManagerProcedureForms
 #End Region
 
                 Me.BankCardAccounts = Me._accountData
-                If _accountingType = DBCommon.AccountingTypeEnum.Расход Then
+                If _accountingType = DBCommon.AccountingTypeEnum.Outcome Then
                     UserBO.SetOpenCreateFormClaimCur(AmaState.CurrentManager.Id, cbOpenFormDialogCreateClaimCur.Checked, _dbTransaction)
                     'здесь будем проверять наличие контакта (по Имени и Фамилии)
                     If _contactId = Guid.Empty Then
@@ -472,7 +472,7 @@ Namespace ManagerProcedureForms
                 ' below, both inside the same database transaction.
                 If Not FormSettings.FormSettingFlags.HasFlag(AccountSettingFlags.DontSaveInDB) Then AccountTransactionBO.Update(Me._accountData, _dbTransaction)
 
-                If _accountingType = DBCommon.AccountingTypeEnum.Расход AndAlso cmbCurClaimsQueue.Text.Equals("не добавлять") = False Then
+                If _accountingType = DBCommon.AccountingTypeEnum.Outcome AndAlso cmbCurClaimsQueue.Text.Equals("не добавлять") = False Then
                     Dim queueNumber As Integer
                     ' Labels map to queue numbers 11 to 15. Example: either second-queue label
                     ' gives 12. A text matching no label leaves queueNumber at 0, which is passed
@@ -518,7 +518,7 @@ Namespace ManagerProcedureForms
                 ' Skipped when a debtor debt was already updated during this save, so that sum is
                 ' not overwritten.
                 If Not _isDebtorDebtUpdated Then
-                    If _accountingType = DBCommon.AccountingTypeEnum.Приход Then
+                    If _accountingType = DBCommon.AccountingTypeEnum.Income Then
                         'Обновляем данные по оплате наших долгов дебитору по данной трансакции в Аккаунт трансакциях.
                         If Not IsCopy AndAlso Not IsDocumentTypeRequired AndAlso Not newTransaction.Isdebtor_debt_idNull Then
                             DeptorDebtsBO.UpdateDebtorDebtByAccountTransactionRow(newTransaction, _claimAmount, _dbTransaction)

@@ -42,7 +42,7 @@ Namespace ManagerProcedureForms
                         SetDbValue(mainRow, "cur_claim_id", newClaimId.ToString(), DBTypeEnum.Guid)
                     End If
                     SetDbValue(mainRow, "is_outcome_on_procedure", CStr(cbOutcomeOnProcedure.Checked), DBTypeEnum.Boolean)
-                Case AccountingTypeEnum.Move
+                Case AccountingTypeEnum.Transfer
                     ' A transfer needs a second row at index 1 of the table. The pair row is only
                     ' assigned here, so for Income and Outcome it keeps whatever the caller passed
                     ' in.
@@ -251,7 +251,7 @@ Namespace ManagerProcedureForms
                 ' A category change on a transfer that repays a claim is neither reported nor
                 ' applied. Clearing the flag stops UpdateClaimHistory from rewriting the
                 ' commitment.
-                If isRepayment AndAlso _accountingType = AccountingTypeEnum.Move Then
+                If isRepayment AndAlso _accountingType = AccountingTypeEnum.Transfer Then
                     updateClaim = _isOptionJ OrElse _isOptionK
                     _categoryChanged = False
                 Else

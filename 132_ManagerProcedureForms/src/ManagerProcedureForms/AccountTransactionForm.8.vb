@@ -48,7 +48,7 @@ Partial Public Class AccountTransactionForm
     ''' Обновление отображения в отчетах для фиксированых счетов
     ''' </summary>
     Private Sub UpdateReportShownState()
-        If _accountingType = AccountingTypeEnum.Rate Then
+        If _accountingType = AccountingTypeEnum.Income Then
             ' Expects cmbAccountTarget to hold a selected NameIdComboItem; the cast reads its ID
             ' directly.
             Dim idForFind = CType(cmbAccountTarget.SelectedItem, OBVEVO.DataUtils.NameIdComboItem).ID
@@ -159,9 +159,9 @@ Partial Public Class AccountTransactionForm
         Using frmAddCategory As New CategoryInputForm()
 
             Select Case _accountingType
-                Case AccountingTypeEnum.Expense
+                Case AccountingTypeEnum.Outcome
                     frmAddCategory.Text = "Новый вид расхода"
-                Case AccountingTypeEnum.Rate
+                Case AccountingTypeEnum.Income
                     frmAddCategory.Text = "Новый источник поступления"
                 Case AccountingTypeEnum.Transfer
                     frmAddCategory.Text = "Новый вид перевода"
@@ -179,8 +179,8 @@ Partial Public Class AccountTransactionForm
 
                     ' Income categories are stored as "I"; expenses and transfers share "E".
                     Select Case Me._accountingType
-                        Case AccountingTypeEnum.Rate : cat = "I"
-                        Case AccountingTypeEnum.Expense,
+                        Case AccountingTypeEnum.Income : cat = "I"
+                        Case AccountingTypeEnum.Outcome,
                              AccountingTypeEnum.Transfer : cat = "E"
                     End Select
 
@@ -241,7 +241,7 @@ Partial Public Class AccountTransactionForm
         If Not String.IsNullOrEmpty(tbPayer.Text) Then
             ' The same payer field is labelled as recipient for expenses and as payer for income
             ' and transfers.
-            If _accountingType = AccountingTypeEnum.Expense Then
+            If _accountingType = AccountingTypeEnum.Outcome Then
                 _accountTargetText &= ", получатель: " & tbPayer.Text
             Else
                 _accountTargetText &= ", плательщик: " & tbPayer.Text
@@ -261,14 +261,14 @@ Partial Public Class AccountTransactionForm
         Dim result As String = String.Empty
 
         Select Case _accountingType
-            Case AccountingTypeEnum.Rate
+            Case AccountingTypeEnum.Income
                 If transaction.account_id.Equals(CType(cmbAccountTarget.SelectedItem, OBVEVO.DataUtils.NameIdComboItem).ID) Then
                     result = result & "Доход со счета " & cmbAccountTarget.Text
                 Else
                     result = result & "Изменили счет на " & cmbAccountTarget.Text
                     _hasChanges = True
                 End If
-            Case AccountingTypeEnum.Expense
+            Case AccountingTypeEnum.Outcome
                 If transaction.account_id.Equals(CType(cmbAccountTarget.SelectedItem, OBVEVO.DataUtils.NameIdComboItem).ID) Then
                     result = result & "Расход со счета " & cmbAccountTarget.Text
                 Else
@@ -330,7 +330,7 @@ Partial Public Class AccountTransactionForm
         End If
 
         If Not transaction.IspayerNull() AndAlso Not transaction.payer.Equals(tbPayer.Text) Then
-            If _accountingType = AccountingTypeEnum.Expense Then
+            If _accountingType = AccountingTypeEnum.Outcome Then
                 result = result & ", изменили получателя " & transaction.payer & " на " & tbPayer.Text
             Else
                 result = result & ", изменили плательщика " & transaction.payer & " на " & tbPayer.Text
@@ -377,7 +377,7 @@ Partial Public Class AccountTransactionForm
         ' Saving and starting another entry is allowed only for income, when the "open claim form"
         ' box is checked, or when the claims queue is set to "не добавлять". Otherwise the user
         ' only gets an info message.
-        If ((_accountingType = AccountingTypeEnum.Rate) OrElse
+        If ((_accountingType = AccountingTypeEnum.Income) OrElse
             (cbOpenFormDialogCreateClaimCur.Checked) OrElse
                    (cmbCurClaimsQueue.SelectedItem.Equals("не добавлять"))
         ) Then

@@ -184,7 +184,7 @@ Partial Public Class AccountTransactionForm
             ElseIf CDbl(group) = 3 Then
                 accountType = DBCommon.AccountTypeEnum.Pledge
             ElseIf CDbl(group) = 4 Then
-                accountType = DBCommon.AccountTypeEnum.Deposit
+                accountType = DBCommon.AccountTypeEnum.Earnest
             End If
             result = accountType
         End If
@@ -317,7 +317,7 @@ Partial Public Class AccountTransactionForm
                 Exit Sub
             End If
 
-            If item.Name.Equals("Задатки") AndAlso accountType = DBCommon.AccountTypeEnum.Deposit Then
+            If item.Name.Equals("Задатки") AndAlso accountType = DBCommon.AccountTypeEnum.Earnest Then
                 combo.SelectedIndex = i
                 Exit Sub
             End If

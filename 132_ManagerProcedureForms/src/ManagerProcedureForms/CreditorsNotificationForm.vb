@@ -410,7 +410,7 @@ Partial Public Class CreditorsNotificationForm
                     Else
                         ' The final .doc goes into a subfolder named _docName under the procedure
                         ' output folder.
-                        Dim outputFolder = Global.Approvals.OutputFolderHelper.GetOutputFolderPath(ManProcRowCache.manproc_id, DBCommon.MailTypeEnum.InMail)
+                        Dim outputFolder = Global.Approvals.OutputFolderHelper.GetOutputFolderPath(ManProcRowCache.manproc_id, DBCommon.MailTypeEnum.MailOut)
                         Dim subFolder = Path.Combine(outputFolder, _docName)
                         Directory.CreateDirectory(subFolder)
 

@@ -582,7 +582,7 @@ Partial Public Class MainController
             ' again in the next.
             Dim CreditorClaimDataTable = New CreditorRegistryDS()
 
-            Dim formNewClPay = New AccountTransactionForm(AMAState.ManProcId, AccountingModelBase.AccountingAccount, AccountingTypeEnum.CreditorNotAppeared,
+            Dim formNewClPay = New AccountTransactionForm(AMAState.ManProcId, AccountingModelBase.AccountingAccount, AccountingTypeEnum.Outcome,
                                                         withClaim, True, markAllExists, markAllExcludeBills,
                                                             False, CreditorClaimDataTable, Guid.Empty, False, False, Guid.Empty)
 

@@ -219,7 +219,7 @@ Namespace ManagerProcedureForms
                 mailId = mailInRow.mail_id
                 manProcId = mailInRow.manproc_id
                 If Not mailInRow.IsauthorNull Then authorId = mailInRow.author
-                MailType = OBVEVO.Data.DBCommon.MailTypeEnum.Mail
+                MailType = OBVEVO.Data.DBCommon.MailTypeEnum.MailIn
             Else
 
                 Dim MailOutDataTable As OBVEVO.Data.MailOutDS.MailOutDataTable = OBVEVO.Data.BO.MailOutBO.GetById(mailObjectId).MailOut
@@ -230,15 +230,15 @@ Namespace ManagerProcedureForms
                     mailId = MailOutRow.mail_id
                     manProcId = MailOutRow.manproc_id
                     If Not MailOutRow.IsauthorNull Then authorId = MailOutRow.author
-                    MailType = OBVEVO.Data.DBCommon.MailTypeEnum.Postal
+                    MailType = OBVEVO.Data.DBCommon.MailTypeEnum.MailOut
                 End If
             End If
 
             Select Case MailType
-                Case OBVEVO.Data.DBCommon.MailTypeEnum.Mail
+                Case OBVEVO.Data.DBCommon.MailTypeEnum.MailIn
                     Dim mailInForm As New MailOutProps.MailInPropsForm(manProcId, mailId, authorId, Guid.Empty, False)
                     mailInForm.ShowDialog(_mainForm)
-                Case OBVEVO.Data.DBCommon.MailTypeEnum.Postal
+                Case OBVEVO.Data.DBCommon.MailTypeEnum.MailOut
                     Dim mailOutForm As New MailOutProps.MailOutPropsForm(manProcId, mailId, authorId, Guid.Empty, False, False, Nothing, 0)
                     mailOutForm.ShowDialog(_mainForm)
             End Select

@@ -549,7 +549,7 @@ Partial Public Class PacketRequestForm
     End Sub
 
     Private Function CreateFolderForNewFile(fileName As String) As String
-        Dim folderWithFile As String = Approvals.FileStoragePaths.GetFilePath(ManagerProcedureBO.GetByManProcId(_requestLink).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.Out)
+        Dim folderWithFile As String = Approvals.FileStoragePaths.GetFilePath(ManagerProcedureBO.GetByManProcId(_requestLink).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
         If Not Directory.Exists(folderWithFile) Then
             Directory.CreateDirectory(folderWithFile)
         End If
@@ -578,7 +578,7 @@ Partial Public Class PacketRequestForm
     Private Function CreateNewFileName(fileName As String) As String
         Dim countFile As Integer = 1
         Dim newFileName As String = $"{fileName}_{countFile.ToString()}"
-        Dim tempFolder = Approvals.FileStoragePaths.GetFilePath(ManagerProcedureBO.GetByManProcId(_requestLink).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.Out)
+        Dim tempFolder = Approvals.FileStoragePaths.GetFilePath(ManagerProcedureBO.GetByManProcId(_requestLink).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
         If Not Directory.Exists(tempFolder) Then
             Directory.CreateDirectory(tempFolder)
         End If

@@ -9,9 +9,9 @@ Public Class FolderPaths
         Dim moneyOperationFolder = BO.FileStorageBO.CreateMoneyOperationFolder(ID, Nothing)
 
         Select Case accountingType
-            Case DBCommon.AccountingTypeEnum.Expense
+            Case DBCommon.AccountingTypeEnum.Outcome
                 Return System.IO.Path.Combine(moneyOperationFolder, "Расходы")
-            Case DBCommon.AccountingTypeEnum.Incoming
+            Case DBCommon.AccountingTypeEnum.Income
                 Return System.IO.Path.Combine(moneyOperationFolder, "Доходы")
             Case DBCommon.AccountingTypeEnum.Transfer
                 Return System.IO.Path.Combine(moneyOperationFolder, "Переносы")

@@ -88,7 +88,7 @@ Namespace CreditorClaims
                 ' on top of its own remainder.
                 If accountRecord.account_group = AccountingGroupsEnum.BailSecurity Then
                     currentSum +=
-                        AccountGroupInfoHelper.GetBalanceSumByType(_manproc_id, AccountTypeEnum.BailSecurity)
+                        AccountGroupInfoHelper.GetBalanceSumByType(_manproc_id, AccountTypeEnum.Pledge)
                 End If
 
                 If CheckDeptorAccountGroup(accountRecord) Then

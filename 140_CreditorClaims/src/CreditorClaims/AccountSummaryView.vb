@@ -207,7 +207,7 @@ Partial Public Class AccountSummaryView
     ''' italics.
     ''' </summary>
     Private Sub ColorRowFont(row As Xceed.Grid.DataRow)
-        If Not (row.Cells("transaction_type").Value = DBCommon.AccountingTypeEnum.ACCOUNTING_OPERATION_OUTCOME_ON_BANK_CHARGE_TYPE OrElse row.Cells("transaction_type").Value = DBCommon.AccountingTypeEnum.ACCOUNTING_OPERATION_TRANSFER_WITHOUT_CHARGE_TYPE) Then
+        If Not (row.Cells("transaction_type").Value = DBCommon.AccountingTypeEnum.Outcome OrElse row.Cells("transaction_type").Value = DBCommon.AccountingTypeEnum.Transfer) Then
             If Not row.Cells("income_is_confirmed").Value Then
                 row.Font = New Font(GRID_COMBOLIST_FONT_NAME, 10, FontStyle.Italic)
             Else
@@ -244,10 +244,10 @@ Partial Public Class AccountSummaryView
         ' A DBNull type is treated as 0.
         If Not IsDBNull(row.Cells("transaction_type").Value) Then transactionType = CInt(row.Cells("transaction_type").Value)
 
-        If (transactionType = DBCommon.AccountingTypeEnum.ACCOUNTING_OPERATION_OUTCOME_ON_BANK_CHARGE_TYPE OrElse transactionType = DBCommon.AccountingTypeEnum.ACCOUNTING_OPERATION_TRANSFER_WITHOUT_CHARGE_TYPE) AndAlso (Not row.Cells(indexNotConfirmed).Value) Then
+        If (transactionType = DBCommon.AccountingTypeEnum.Outcome OrElse transactionType = DBCommon.AccountingTypeEnum.Transfer) AndAlso (Not row.Cells(indexNotConfirmed).Value) Then
             Return Color.FromArgb(128, 128, 128)
         End If
-        If transactionType = DBCommon.AccountingTypeEnum.ACCOUNTING_OPERATION_INCOME_ON_BANK_CHARGE_TYPE AndAlso Not row.Cells(incomeIndexNotConfirmed).Value Then
+        If transactionType = DBCommon.AccountingTypeEnum.Income AndAlso Not row.Cells(incomeIndexNotConfirmed).Value Then
             Return Color.FromArgb(128, 128, 128)
         End If
 

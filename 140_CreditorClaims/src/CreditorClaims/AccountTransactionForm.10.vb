@@ -272,9 +272,9 @@ Partial Public Class AccountTransactionForm
 
             Dim accCategoryId = CStr(DirectCast(cmb.SelectedItem, OBVEVO.DataUtils.NameIdComboItem).Group)
             Select Case accCategoryId
-                Case 1 : result = OBVEVO.Data.DBCommon.AccountTypeEnum.Account
-                Case 3 : result = OBVEVO.Data.DBCommon.AccountTypeEnum.Deposit_Account
-                Case 4 : result = OBVEVO.Data.DBCommon.AccountTypeEnum.Security_Account
+                Case 1 : result = OBVEVO.Data.DBCommon.AccountTypeEnum.Main
+                Case 3 : result = OBVEVO.Data.DBCommon.AccountTypeEnum.Pledge
+                Case 4 : result = OBVEVO.Data.DBCommon.AccountTypeEnum.Earnest
             End Select
             Return result
         End If
@@ -325,13 +325,13 @@ Partial Public Class AccountTransactionForm
     Private Sub SelectAccountByType(ByVal cmb As ComboBox, ByVal type As OBVEVO.Data.DBCommon.AccountTypeEnum)
         For i As Integer = 0 To cmb.Items.Count - 1
             Dim curItem As OBVEVO.DataUtils.NameIdComboItem = DirectCast(cmb.Items(i), OBVEVO.DataUtils.NameIdComboItem)
-            If curItem.Name.Equals("Основной") AndAlso type = OBVEVO.Data.DBCommon.AccountTypeEnum.Account Then
+            If curItem.Name.Equals("Основной") AndAlso type = OBVEVO.Data.DBCommon.AccountTypeEnum.Main Then
                 cmb.SelectedIndex = i
                 Exit For
-            ElseIf curItem.Name.Equals("Задатки") AndAlso type = OBVEVO.Data.DBCommon.AccountTypeEnum.Security_Account Then
+            ElseIf curItem.Name.Equals("Задатки") AndAlso type = OBVEVO.Data.DBCommon.AccountTypeEnum.Earnest Then
                 cmb.SelectedIndex = i
                 Exit For
-            ElseIf curItem.Name.Equals("Залоговый") AndAlso type = OBVEVO.Data.DBCommon.AccountTypeEnum.Deposit_Account Then
+            ElseIf curItem.Name.Equals("Залоговый") AndAlso type = OBVEVO.Data.DBCommon.AccountTypeEnum.Pledge Then
                 cmb.SelectedIndex = i
                 Exit For
             End If

@@ -22,7 +22,7 @@ Partial Public Class AccountTransactionForm
         ' Configures labels, visibility and preselected values per accounting type. An Internal
         ' transfer is stored as two rows, one per account group.
         Select Case _accountingType
-            Case DBCommon.AccountingTypeEnum.Internal
+            Case DBCommon.AccountingTypeEnum.Transfer
                 ' IIf evaluates both branches, so AccountTransaction(1) is read for every transfer
                 ' and must exist as the second leg. A negative amount makes TransactionRow the
                 ' source leg. A zero or positive amount makes it the target leg.
@@ -149,8 +149,8 @@ Partial Public Class AccountTransactionForm
                         linkOpenClaim.Visible = True
                     End If
                 End If
-            Case DBCommon.AccountingTypeEnum.IncomeReturn, DBCommon.AccountingTypeEnum.Outcome
-                If _accountingType = DBCommon.AccountingTypeEnum.IncomeReturn Then
+            Case DBCommon.AccountingTypeEnum.Correction, DBCommon.AccountingTypeEnum.Outcome
+                If _accountingType = DBCommon.AccountingTypeEnum.Correction Then
 
                     Dim accountCategories As AccountDS
                     lblCategory.Text = "Источник поступления:"
@@ -295,7 +295,7 @@ Partial Public Class AccountTransactionForm
                                     Dim item = CType(cmbAccountTarget.Items(i), NameIdComboItem)
                                     If item.Name.Equals("Собственные средства АУ") Then
                                         cmbAccountTarget.SelectedIndex = i
-                                        BindAccountComboBox(cmbDebtorAccountTarget, DBCommon.AccountTypeEnum.AUSelf, True)
+                                        BindAccountComboBox(cmbDebtorAccountTarget, DBCommon.AccountTypeEnum.OwnFunds, True)
                                     End If
                                 Next
                             End If
@@ -307,7 +307,7 @@ Partial Public Class AccountTransactionForm
                                         Dim item = CType(cmbAccountTarget.Items(i), NameIdComboItem)
                                         If item.Name.Equals("Собственные средства АУ") Then
                                             cmbAccountTarget.SelectedIndex = i
-                                            BindAccountComboBox(cmbDebtorAccountTarget, DBCommon.AccountTypeEnum.AUSelf, True)
+                                            BindAccountComboBox(cmbDebtorAccountTarget, DBCommon.AccountTypeEnum.OwnFunds, True)
                                         End If
                                     Next
 
@@ -526,11 +526,11 @@ Partial Public Class AccountTransactionForm
                                 Case 1
                                     accountTypeN = DBCommon.AccountTypeEnum.Main
                                 Case 4
-                                    accountTypeN = DBCommon.AccountTypeEnum.BU
+                                    accountTypeN = DBCommon.AccountTypeEnum.Earnest
                                 Case 3
-                                    accountTypeN = DBCommon.AccountTypeEnum.FL
+                                    accountTypeN = DBCommon.AccountTypeEnum.Pledge
                                 Case Else
-                                    accountTypeN = DBCommon.AccountTypeEnum.AUSelf
+                                    accountTypeN = DBCommon.AccountTypeEnum.OwnFunds
                             End Select
                             BindAccountComboBox(cmbDebtorAccountTarget, accountTypeN, True)
                         End If
@@ -542,7 +542,7 @@ Partial Public Class AccountTransactionForm
 
 
                         If debtorAccount.Isaccount_typeNull Then
-                            BindAccountComboBox(cmbDebtorAccountTarget, DBCommon.AccountTypeEnum.AUSelf, True)
+                            BindAccountComboBox(cmbDebtorAccountTarget, DBCommon.AccountTypeEnum.OwnFunds, True)
                         Else
                             BindAccountComboBox(cmbDebtorAccountTarget, CType(debtorAccount.account_type, DBCommon.AccountTypeEnum), True)
                         End If
@@ -570,7 +570,7 @@ Partial Public Class AccountTransactionForm
 
 
         Select Case _accountingType
-            Case DBCommon.AccountingTypeEnum.IncomeReturn
+            Case DBCommon.AccountingTypeEnum.Correction
                 pvAccountTarget.ControlValidate(_validationContext.ValidateRequired(Me.cmbAccountTarget))
                 ValidateAccountCombo(_validationContext, cmbDebtorAccountTarget)
             Case DBCommon.AccountingTypeEnum.Outcome
@@ -592,7 +592,7 @@ Partial Public Class AccountTransactionForm
                     _validationContext.MarkValid(Me.tbPayer)
                 End If
 
-            Case DBCommon.AccountingTypeEnum.Internal
+            Case DBCommon.AccountingTypeEnum.Transfer
                 pvAccountTarget.ControlValidate(_validationContext.ValidateRequired(Me.cmbAccountTarget))
                 pvAccountSource.ControlValidate(_validationContext.ValidateRequired(Me.cmbAccountSource))
                 ValidateAccountCombo(_validationContext, cmbDebtorAccountTarget)

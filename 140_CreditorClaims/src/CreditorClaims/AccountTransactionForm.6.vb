@@ -56,7 +56,7 @@ Partial Public Class AccountTransactionForm
     Private Sub UpdateShowInReport()
         ' Requires a selected target account and a result row for it. The transaction shows in the
         ' report only when the account is included in reports and the checkbox is unchecked.
-        If Not TransactionRow Is Nothing And _accountingType = DBCommon.AccountingTypeEnum.Collecting Then
+        If Not TransactionRow Is Nothing And _accountingType = DBCommon.AccountingTypeEnum.Income Then
             Dim accountId As Guid = DirectCast(cmbAccountTarget.SelectedItem,
                                          DataUtils.NameIdComboItem).ID
             Dim accountResult = AccountBO.GetById(accountId)
@@ -153,7 +153,7 @@ Partial Public Class AccountTransactionForm
         End If
 
         Select Case _accountingType
-            Case DBCommon.AccountingTypeEnum.Collecting, DBCommon.AccountingTypeEnum.Consumption
+            Case DBCommon.AccountingTypeEnum.Income, DBCommon.AccountingTypeEnum.Outcome
                 ' Changes made while the combo lacks focus, such as programmatic selection, do not
                 ' rebind the debtor account list.
                 If sender Is cmbAccountTarget AndAlso cmbAccountTarget.Focused AndAlso cmbAccountTarget.SelectedIndex <> -1 Then
@@ -162,7 +162,7 @@ Partial Public Class AccountTransactionForm
                 UpdateShowInReport()
         End Select
         Select Case _accountingType
-            Case DBCommon.AccountingTypeEnum.TransferBetweenBankAccounts
+            Case DBCommon.AccountingTypeEnum.Transfer
                 If sender Is cmbAccountTarget Then BindAccountComboBox(cmbDebtorAccountTarget, GetAccountType(cmbDebtorAccountTarget), True)
                 If sender Is cmbAccountSource Then BindAccountComboBox(cmbDebtorAccountSource, GetAccountType(cmbDebtorAccountSource), True)
         End Select
@@ -295,7 +295,7 @@ Partial Public Class AccountTransactionForm
             If _dialogSuppressed Then
                 ' Statistics are sent inside the same transaction, so a later rollback discards
                 ' them together with the row.
-                If Not _isClosing AndAlso _accountingType = DBCommon.AccountingTypeEnum.Collecting Then
+                If Not _isClosing AndAlso _accountingType = DBCommon.AccountingTypeEnum.Income Then
                     controller.DoSendStatisticToDatamart(Interop.Datamart.
                                                         DMStatisticSections.Statistic_ProcessDataOfMovingFunds, _dbTransaction)
                     If tbPayer.Text <> String.Empty Then
@@ -329,7 +329,7 @@ Partial Public Class AccountTransactionForm
                         End If
                     End If
 
-                ElseIf _accountingType = DBCommon.AccountingTypeEnum.Consumption Then
+                ElseIf _accountingType = DBCommon.AccountingTypeEnum.Outcome Then
                     ' Only the first matching flag chooses the statistics section. Reordering
                     ' these branches changes which section is reported.
                     If _isAmountEdited Then
@@ -429,7 +429,7 @@ Partial Public Class AccountTransactionForm
 
             Me.AccountSet = _accountData
 
-            If _accountingType = DBCommon.AccountingTypeEnum.Consumption Then
+            If _accountingType = DBCommon.AccountingTypeEnum.Outcome Then
                 UserBO.SetOpenCreateFormClaimCur(WorkspaceState.CurrentUser.Id, cbOpenFormDialogCreateClaimCur.Checked, _dbTransaction)
 
                 If _contactId = Guid.Empty Then
@@ -461,7 +461,7 @@ Partial Public Class AccountTransactionForm
                 AccountTransactionBO.Update(_accountData, _dbTransaction)
             End If
 
-            If _accountingType = DBCommon.AccountingTypeEnum.Consumption Then
+            If _accountingType = DBCommon.AccountingTypeEnum.Outcome Then
 
                 ' Maps the queue labels onto queue numbers 11 to 15. A label matching no case
                 ' leaves queueIndex at 0, and "0" is passed on.
@@ -505,7 +505,7 @@ Partial Public Class AccountTransactionForm
             ' set this flag. Skipping the update here keeps the repayment from being counted
             ' twice.
             If Not _debtorDebtUpdated Then
-                If _accountingType = DBCommon.AccountingTypeEnum.Collecting Then
+                If _accountingType = DBCommon.AccountingTypeEnum.Income Then
                     If Not _isCopy AndAlso Not _dialogSuppressed Then
                         If Not mainRow.Isdebtor_debt_idNull() Then
                             DeptorDebtsBO.UpdateDebtorDebtByAccountTransactionRow(mainRow, Me._calculatedAmount, _dbTransaction)

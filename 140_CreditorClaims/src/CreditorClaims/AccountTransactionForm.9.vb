@@ -157,7 +157,7 @@ Partial Public Class AccountTransactionForm
         Dim rowAccount As AccountDS.AccountRow = Nothing
 
         ' Only income entries show the report flag.
-        If _accountingType <> DBCommon.AccountingTypeEnum.Przhod Then
+        If _accountingType <> DBCommon.AccountingTypeEnum.Income Then
             cbReportShown.Visible = False
         Else
             ' Requires a NameIdComboItem to be selected.
@@ -262,11 +262,11 @@ Partial Public Class AccountTransactionForm
         Using frmCategory As New CategoryInputForm()
             With frmCategory
                 Select Case _accountingType
-                    Case DBCommon.AccountingTypeEnum.Rashod
+                    Case DBCommon.AccountingTypeEnum.Outcome
                         .Text = "Новый вид расхода"
-                    Case DBCommon.AccountingTypeEnum.Przhod
+                    Case DBCommon.AccountingTypeEnum.Income
                         .Text = "Новый источник поступления"
-                    Case DBCommon.AccountingTypeEnum.Perevod
+                    Case DBCommon.AccountingTypeEnum.Transfer
                         .Text = "Новый вид перевода"
                 End Select
 
@@ -277,9 +277,9 @@ Partial Public Class AccountTransactionForm
                     If category.IndexOf(.Category) = (-1) Then
                         Dim varTypeCategory = String.Empty
                         Select Case _accountingType
-                            Case DBCommon.AccountingTypeEnum.Przhod
+                            Case DBCommon.AccountingTypeEnum.Income
                                 varTypeCategory = "I"
-                            Case DBCommon.AccountingTypeEnum.Rashod, DBCommon.AccountingTypeEnum.Perevod
+                            Case DBCommon.AccountingTypeEnum.Outcome, DBCommon.AccountingTypeEnum.Transfer
                                 varTypeCategory = "E"
                         End Select
                         Try
@@ -352,7 +352,7 @@ Partial Public Class AccountTransactionForm
         If Not String.IsNullOrEmpty(tbPayer.Text) Then
 
             ' Rashod labels the counterparty as recipient, every other type as payer.
-            If _accountingType = DBCommon.AccountingTypeEnum.Rashod Then
+            If _accountingType = DBCommon.AccountingTypeEnum.Outcome Then
 
                 _logDetailPrefix &= ", получатель: " & tbPayer.Text
             Else
@@ -377,7 +377,7 @@ Partial Public Class AccountTransactionForm
         Dim info As String = String.Empty
 
         Select Case _accountingType
-            Case DBCommon.AccountingTypeEnum.Perevod
+            Case DBCommon.AccountingTypeEnum.Transfer
 
                 If accTransRow.account_id.Equals(DirectCast(cmbAccountTarget.SelectedItem, NameIdComboItem).ID) Then
                     info &= "Доход со счета " & cmbAccountTarget.Text
@@ -386,7 +386,7 @@ Partial Public Class AccountTransactionForm
                     _hasChanges = True
                 End If
 
-            Case DBCommon.AccountingTypeEnum.Rashod
+            Case DBCommon.AccountingTypeEnum.Outcome
 
                 If accTransRow.account_id.Equals(DirectCast(cmbAccountTarget.SelectedItem, NameIdComboItem).ID) Then
                     info &= "Расход со счета " & cmbAccountTarget.Text
@@ -395,7 +395,7 @@ Partial Public Class AccountTransactionForm
                     _hasChanges = True
                 End If
 
-            Case DBCommon.AccountingTypeEnum.Przhod
+            Case DBCommon.AccountingTypeEnum.Income
 
                 If accTransRow.account_id.Equals(DirectCast(cmbAccountTarget.SelectedItem, NameIdComboItem).ID) Then
                     info &= "Доход со счета " & cmbAccountTarget.Text
@@ -455,7 +455,7 @@ Partial Public Class AccountTransactionForm
 
         If Not accTransRow.IspayerNull Then
             If Not accTransRow.payer.Equals(tbPayer.Text) Then
-                If _accountingType = DBCommon.AccountingTypeEnum.Rashod Then
+                If _accountingType = DBCommon.AccountingTypeEnum.Outcome Then
 
                     info &= ", изменили получателя " & accTransRow.payer & " на " & tbPayer.Text
                     _hasChanges = True
@@ -508,7 +508,7 @@ Partial Public Class AccountTransactionForm
         ' or when the queue is set to "не добавлять". Otherwise the user is told why and nothing
         ' is saved. When the first two conditions are false, an item must be selected in
         ' cmbCurClaimsQueue.
-        If _accountingType = DBCommon.AccountingTypeEnum.Przhod OrElse cbOpenFormDialogCreateClaimCur.Checked OrElse cmbCurClaimsQueue.SelectedItem.Equals("не добавлять") Then
+        If _accountingType = DBCommon.AccountingTypeEnum.Income OrElse cbOpenFormDialogCreateClaimCur.Checked OrElse cmbCurClaimsQueue.SelectedItem.Equals("не добавлять") Then
 
             ' This entry is saved through the OK button's handler before the next form opens. Then
             ' this form is hidden and closed.

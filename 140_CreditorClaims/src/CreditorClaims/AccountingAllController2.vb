@@ -154,7 +154,7 @@ Public Class AccountingAllController2
                 Me.EditTransfer(transactionId)
             ' Loss rows open the account dialog instead of a transaction form, and refresh
             ' whatever the dialog returns. Other types not listed here do nothing.
-            Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Loss
+            Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Correction
                 Dim accountId As Guid = Me.AMAState.CurrentRow("account_id")
                 Dim accountForm As New AccountGroupForm2(accountId, Me.AMAState.ManProcId)
                 accountForm.ShowDialog()

@@ -523,7 +523,7 @@ Public Class AccountingController
         End Try
 
         ' EnabledCommand requires a single selected row, so CurrentRow is set here.
-        DocCommandsSelectAccount(CType(Me.AMAState.CurrentRow("transaction_id"), Guid), DBCommon.AccountingTypeEnum.NONE)
+        DocCommandsSelectAccount(CType(Me.AMAState.CurrentRow("transaction_id"), Guid), DBCommon.AccountingTypeEnum.None)
     End Sub
 
     Private Sub DocCommandsAccountTransactionCopy()
@@ -532,7 +532,7 @@ Public Class AccountingController
             Return
         End If
 
-        DocCommandsSelectAccount4(CType(Me.AMAState.CurrentRow("transaction_id"), Guid), DBCommon.AccountingTypeEnum.NONE)
+        DocCommandsSelectAccount4(CType(Me.AMAState.CurrentRow("transaction_id"), Guid), DBCommon.AccountingTypeEnum.None)
     End Sub
     Private Sub DocCommandsSelectAccount4(ByVal dificationId As Guid, ByVal cal_group_title As DBCommon.AccountingTypeEnum)
         ' Copy silently does nothing for an empty id or for types other than income, outcome and

@@ -153,7 +153,7 @@ Partial Public Class ActionDocumentForm
                 Return Nothing
             Else
                 ' Non-outgoing types end here with no record and no message.
-                If mailType = DBCommon.MailTypeEnum.Исходящее Then
+                If mailType = DBCommon.MailTypeEnum.MailOut Then
                     ' The selected document's id is passed as the template id and compared with
                     ' template GUIDs in CreateMailOutRecord. With eEfrsbSetting the user must
                     ' confirm the record in MailOutForm.
@@ -176,10 +176,10 @@ Partial Public Class ActionDocumentForm
         Dim selectedDoc As DocumentDS.DocumentRow = GetSelectedDocument
         If selectedDoc IsNot Nothing Then
             If selectedDoc.Ismail_typeNull Then
-                mailType = DBCommon.MailTypeEnum.Исходящее
+                mailType = DBCommon.MailTypeEnum.MailOut
             Else
                 mailType = CInt(selectedDoc.mail_type)
-                If mailType = DBCommon.MailTypeEnum.Неопределено Then mailType = DBCommon.MailTypeEnum.Исходящее
+                If mailType = DBCommon.MailTypeEnum.Undefined Then mailType = DBCommon.MailTypeEnum.MailOut
             End If
 
             Return

@@ -569,7 +569,7 @@ Partial Public Class CreditorsNotificationForm
                     End If
                     ' The document goes into the outgoing correspondence folder, under a subfolder
                     ' named after the document.
-                    Dim outgoingFolder As String = Path.Combine(App.Interop.CorrespondenceFolders.GetMailTypeFolder(ManProcRowCache.manproc_id, DBCommon.MailTypeEnum.Outgoing), _docName)
+                    Dim outgoingFolder As String = Path.Combine(App.Interop.CorrespondenceFolders.GetMailTypeFolder(ManProcRowCache.manproc_id, DBCommon.MailTypeEnum.MailOut), _docName)
                     Directory.CreateDirectory(outgoingFolder)
                     ' The dots were already removed from creditor names by GetFileName, so
                     ' ChangeExtension here cannot cut off part of the name.

@@ -114,7 +114,7 @@ Namespace CreditorClaims
         Public Sub EVRONOOpenExportForm(owner As System.Windows.Forms.Form, amaUserId As Guid) Implements IDebtorAccountsTabBridge.EVRONOOpenExportForm
             ' The export form is shown without an owner and centred on screen, not over the
             ' caller's form.
-            Using frm = valvinia.mod.evrono.binded.Module.ExportPackage(App.Interop.CorrespondenceFolders.GetMailTypeFolder(amaUserId, OBVEVO.Data.DBCommon.MailTypeEnum.debitorItem), False, OBVEVO.Data.DB.g_Connection.ConnectionString, owner, amaUserId)
+            Using frm = valvinia.mod.evrono.binded.Module.ExportPackage(App.Interop.CorrespondenceFolders.GetMailTypeFolder(amaUserId, OBVEVO.Data.DBCommon.MailTypeEnum.MailOut), False, OBVEVO.Data.DB.g_Connection.ConnectionString, owner, amaUserId)
                 frm.StartPosition = FormStartPosition.CenterScreen
                 frm.ShowDialog()
             End Using

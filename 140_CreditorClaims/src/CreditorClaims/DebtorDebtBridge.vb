@@ -198,7 +198,7 @@ Namespace CreditorClaims
             Dim dsAccount As New OBVEVO.Data.AccountDS
             Using frm As New AccountTransactionForm(AMAState.ManProcId, Guid.Empty,
                                                     AccountingViewState.AccountingAccount,
-                                                    OBVEVO.Data.DBCommon.AccountingTypeEnum.income,
+                                                    OBVEVO.Data.DBCommon.AccountingTypeEnum.Income,
                                                     False, False, False, True, Nothing, Nothing,
                                                     False,
                                                     dsAccount,
@@ -233,7 +233,7 @@ Namespace CreditorClaims
             Dim dsAccount As New OBVEVO.Data.AccountDS
             Using frm As New AccountTransactionForm(AMAState.ManProcId, Guid.Empty,
                                                     AccountingViewState.AccountingAccount,
-                                                    OBVEVO.Data.DBCommon.AccountingTypeEnum.income,
+                                                    OBVEVO.Data.DBCommon.AccountingTypeEnum.Income,
                                                     False, False, False, True, Nothing, Nothing,
                                                     False,
                                                     dsAccount,
@@ -253,7 +253,7 @@ Namespace CreditorClaims
 
             ' Opens an existing income transaction for viewing only.
             Using frm As New AccountTransactionForm(AMAState.ManProcId, transactionId,
-                                                          OBVEVO.Data.DBCommon.AccountingTypeEnum.income, False, True, False, False, False, Nothing,
+                                                          OBVEVO.Data.DBCommon.AccountingTypeEnum.Income, False, True, False, False, False, Nothing,
                                                           Nothing, False,
                                                           True, Nothing)
                 ' The new FormOptions replaces whatever settings the constructor set, so

@@ -416,7 +416,7 @@ Namespace CreditorClaims
                     ' Only factoring, income and outcome operations use the stored flag. Every
                     ' other type counts as confirmed, so its amount goes into both balance rows.
                     Select Case _transactionType
-                        Case AccountingTypeEnum.FactoringOperation, AccountingTypeEnum.Income, AccountingTypeEnum.Outcome
+                        Case AccountingTypeEnum.Transfer, AccountingTypeEnum.Income, AccountingTypeEnum.Outcome
                             Return Fconfirmd
                         Case Else
                             Return True

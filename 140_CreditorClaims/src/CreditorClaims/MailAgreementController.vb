@@ -131,7 +131,7 @@ Namespace CreditorClaims
             Else
                 pk = CType(AMAState.CurrentRow, MailAgreementDS.MailAgreementRow).mail_id
             End If
-            Dim f As New MailRegistryForms.MailPropertiesForm(AMAState.ManProcId, pk, DBCommon.MailTypeEnum.mailagreement, WorkspaceState.CurrentUser.Id, False)
+            Dim f As New MailRegistryForms.MailPropertiesForm(AMAState.ManProcId, pk, DBCommon.MailTypeEnum.MailAgreement, WorkspaceState.CurrentUser.Id, False)
             f.ShowDialog(AMAState.MainForm)
             DoCommand("Refresh")
         End Sub
@@ -162,7 +162,7 @@ Namespace CreditorClaims
                 ' action-log entry is written only when logging is enabled and fom is 0.
                 For Each row As MailAgreementDS.MailAgreementRow In AMAState.SelectedRows
                     OBVEVO.Data.BO.Mail.MailAgreementBO.Delete(row.mail_id)
-                    GARTARO.Data.CS.AttachedFile.AttachedFileHelper.TryDeleteFolder(GARTARO.Data.CS.AttachedFile.AttachedFileHelper.GetCurrentFilesPath(row.manproc_id, row.mail_id, DBCommon.MailTypeEnum.mailagreement), AMAState.MainForm)
+                    GARTARO.Data.CS.AttachedFile.AttachedFileHelper.TryDeleteFolder(GARTARO.Data.CS.AttachedFile.AttachedFileHelper.GetCurrentFilesPath(row.manproc_id, row.mail_id, DBCommon.MailTypeEnum.MailAgreement), AMAState.MainForm)
 
                     ' DATAMART-47: выводить запись в журнал действий
                     If Settings.Instance.ASaveLog AndAlso Launcher.Host.fom = 0 Then

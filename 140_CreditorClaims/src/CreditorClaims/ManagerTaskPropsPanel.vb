@@ -1304,7 +1304,7 @@ Namespace CreditorClaims
             Dim attention As Integer = 1
             Dim nameConcat = letterTitle + "_" + attention.ToString()
             'Получаем название рабочей папки в зависимости от текущего дела банкротства
-            Dim ServerFolder As String = CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(managProcId).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.ddmtMailOut)
+            Dim ServerFolder As String = CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(managProcId).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
             ' проверяем есть ли он на сервере
             If Not Directory.Exists(ServerFolder) Then
                 ' создаем его
@@ -1575,7 +1575,7 @@ Namespace CreditorClaims
 
         Private Function GetFolderPath(letterTitle As String) As String
 
-            Dim ServerFolder As String = CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(managProcId).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.ddmtMailOut)
+            Dim ServerFolder As String = CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(managProcId).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
             ' проверяем есть ли он на сервере
             If Not Directory.Exists(ServerFolder) Then
                 Directory.CreateDirectory(ServerFolder)

@@ -205,7 +205,7 @@ Namespace CreditorClaims
                 If Not inRow.IsauthorNull() Then
                     authorId = inRow.author
                 End If
-                mailType = DBCommon.MailTypeEnum.Incoming
+                mailType = DBCommon.MailTypeEnum.MailIn
             Else
                 Dim mailOut = OBVEVO.Data.BO.MailOutBO.GetById(mailObjectId).MailOut
                 If mailOut.Count = 0 Then
@@ -217,14 +217,14 @@ Namespace CreditorClaims
                 If Not outRow.IsauthorNull() Then
                     authorId = outRow.author
                 End If
-                mailType = DBCommon.MailTypeEnum.Outgoing
+                mailType = DBCommon.MailTypeEnum.MailOut
             End If
 
             Select Case mailType
-                Case DBCommon.MailTypeEnum.Incoming
+                Case DBCommon.MailTypeEnum.MailIn
                     Dim inForm As New MailRegistryForms.MailInPropsForm(manProcId, mailId, authorId, Guid.Empty, False)
                     inForm.ShowDialog(Controller)
-                Case DBCommon.MailTypeEnum.Outgoing
+                Case DBCommon.MailTypeEnum.MailOut
                     Dim outForm As New MailRegistryForms.MailOutForm(manProcId, mailId, authorId, Guid.Empty, False, False, Nothing, 0)
                     outForm.ShowDialog(Controller)
             End Select

@@ -583,7 +583,7 @@ Partial Public Class PacketRequestForm
     ''' BuildEditRequestWord creates it before copying the document into it.
     ''' </summary>
     Private Function GetSaveDirectory(fileName As String) As String
-        Dim saveDirectory As String = App.Interop.CorrespondenceFolders.GetMailTypeFolder(BO.ManagerProcedureBO.GetByManProcId(_man_proc_id).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.Outcome)
+        Dim saveDirectory As String = App.Interop.CorrespondenceFolders.GetMailTypeFolder(BO.ManagerProcedureBO.GetByManProcId(_man_proc_id).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
         If Not Directory.Exists(saveDirectory) Then
             Directory.CreateDirectory(saveDirectory)
         End If
@@ -613,7 +613,7 @@ Partial Public Class PacketRequestForm
     Private Function GetSaveFolder(fileName As String) As String
         Dim index As Integer = 1
         Dim uniqueName As String = fileName & "_" & index.ToString()
-        Dim mailFolder As String = App.Interop.CorrespondenceFolders.GetMailTypeFolder(BO.ManagerProcedureBO.GetByManProcId(_man_proc_id).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.Outcome)
+        Dim mailFolder As String = App.Interop.CorrespondenceFolders.GetMailTypeFolder(BO.ManagerProcedureBO.GetByManProcId(_man_proc_id).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
         If Not Directory.Exists(mailFolder) Then
             Directory.CreateDirectory(mailFolder)
         End If

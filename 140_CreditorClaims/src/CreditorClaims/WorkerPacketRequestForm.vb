@@ -866,7 +866,7 @@ Public Class WorkerPacketRequestForm
         Dim file As String = baseName
         Dim dir As String
         If Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification Then
-            dir = CorrespondenceFolders.GetMailTypeFolder(Me._manProcId, DBCommon.MailTypeEnum.MailRequest)
+            dir = CorrespondenceFolders.GetMailTypeFolder(Me._manProcId, DBCommon.MailTypeEnum.MailOut)
         Else
             dir = FileStorageBO.GetWorkerOrdersPath(Me._manProcId)
             ' Order files always get a ten-digit day-month-year-hour-minute suffix, so the same
@@ -895,7 +895,7 @@ Public Class WorkerPacketRequestForm
     Private Function GetCurrentFilePath(fileName As String) As String
         Dim resultFolder As String = String.Empty
         If Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification Then
-            resultFolder = CorrespondenceFolders.GetMailTypeFolder(Me._manProcId, DBCommon.MailTypeEnum.MailRequest)
+            resultFolder = CorrespondenceFolders.GetMailTypeFolder(Me._manProcId, DBCommon.MailTypeEnum.MailOut)
             ' Each notification package gets its own subfolder named after the file, while orders
             ' are stored directly in the shared orders folder.
             resultFolder = Path.Combine(resultFolder, fileName)

@@ -1490,7 +1490,7 @@ Public Class MailInPropsForm
     ''' The folder is created only when asked, which happens on save.
     ''' </summary>
     Private Function GetMailFolder(Optional create As Boolean = False) As String
-        Return CorrespondenceFolders.GetOrCreateCaseFolder(_manProcId, _mailId, DBCommon.MailTypeEnum.Incoming, create)
+        Return CorrespondenceFolders.GetOrCreateCaseFolder(_manProcId, _mailId, DBCommon.MailTypeEnum.MailIn, create)
     End Function
 
     Private Sub cbInReportMeasures_CheckedChanged(sender As Object, e As EventArgs) Handles cbInReportMeasures.CheckedChanged

@@ -310,15 +310,15 @@ namespace App.Procedures
             string accountName = string.Empty;
             // is_active forces the "Основной" ledger name even when account_type says otherwise.
             // Its transactions are then added to this row's balance.
-            if ((!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)AccountTypeEnum.Primary) || deptorAccount.is_active)
+            if ((!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)AccountTypeEnum.Main) || deptorAccount.is_active)
             {
                 accountName = "Основной";
             }
-            else if (!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)AccountTypeEnum.Makings)
+            else if (!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)AccountTypeEnum.Earnest)
             {
                 accountName = "Задатки";
             }
-            else if (!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)AccountTypeEnum.Mortgage)
+            else if (!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)AccountTypeEnum.Pledge)
             {
                 accountName = "Залоговый";
             }
@@ -342,7 +342,7 @@ namespace App.Procedures
                         // For a Mortgage account, a transaction tied to a different debtor account
                         // is skipped. Other account types take every transaction of the matched
                         // ledger account.
-                        if (deptorAccount.Isaccount_typeNull() || deptorAccount.account_type != (int)AccountTypeEnum.Mortgage || transaction.Isdeptor_account_idNull() || deptorAccount.deptor_account_id == transaction.deptor_account_id)
+                        if (deptorAccount.Isaccount_typeNull() || deptorAccount.account_type != (int)AccountTypeEnum.Pledge || transaction.Isdeptor_account_idNull() || deptorAccount.deptor_account_id == transaction.deptor_account_id)
                             balance += transaction.amount;
                     }
                 }
@@ -369,7 +369,7 @@ namespace App.Procedures
             accountState = string.Empty;
             // A null type is treated as Regular. Regular accounts get only the action text here;
             // their state comes from the close/block checks below.
-            if (accountRow.Isaccount_typeNull() || accountRow.account_type == (int)AccountTypeEnum.Regular)
+            if (accountRow.Isaccount_typeNull() || accountRow.account_type == (int)AccountTypeEnum.Undefined)
             {
                 if (accountRow.is_blocked)
                 {
@@ -384,14 +384,14 @@ namespace App.Procedures
             {
                 switch ((AccountTypeEnum)accountRow.account_type)
                 {
-                    case AccountTypeEnum.Primary:
+                    case AccountTypeEnum.Main:
                         moveSortCore = "Направлено уведомление-запрос, информирующее, что счет выбран Основным.";
                         if (!accountRow.is_blocked && !accountRow.is_close)
                         {
                             accountState = "Счет выбран для использования в качестве Основного";
                         }
                         break;
-                    case AccountTypeEnum.Makings:
+                    case AccountTypeEnum.Earnest:
                         if (accountRow.is_close)
                         {
                             moveSortCore = "Направлено уведомление-запрос о необходимости закрыть счет";
@@ -406,7 +406,7 @@ namespace App.Procedures
                             accountState = "Специальный счет, открытый для получения Задатков";
                         }
                         break;
-                    case AccountTypeEnum.Mortgage:
+                    case AccountTypeEnum.Pledge:
                         if (accountRow.is_close)
                         {
                             moveSortCore = "Направлено уведомление-запрос о необходимости закрыть счет";

@@ -320,7 +320,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                     // The main account always gets the notice text. Its Result is set only while
                     // it is neither blocked nor closed, because the closing and blocking steps
                     // below replace Result anyway.
-                    case AccountTypeEnum.mainAccount:
+                    case AccountTypeEnum.Main:
                         MeasuresTaken = "Направлено уведомление-запрос, информирующее, что счет выбран Основным.";
                         // Example: for a main account that is closed but has no close date, Result
                         // stays empty.
@@ -329,7 +329,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                         break;
                     // Closing is checked before blocking, so an account that is both closed and
                     // blocked gets the close request.
-                    case AccountTypeEnum.deposits:
+                    case AccountTypeEnum.Earnest:
                         if ( row.is_close )
                             MeasuresTaken = "Направлено уведомление-запрос о необходимости закрыть счет";
                         else if ( row.is_blocked )
@@ -344,7 +344,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                         break;
                     // Same order of checks as for deposits: close first, then block, otherwise the
                     // account is described as the pledge account.
-                    case AccountTypeEnum.pledge:
+                    case AccountTypeEnum.Pledge:
                         if ( row.is_close )
                             MeasuresTaken = "Направлено уведомление-запрос о необходимости закрыть счет";
                         else if ( row.is_blocked )

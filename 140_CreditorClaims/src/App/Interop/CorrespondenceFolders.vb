@@ -22,15 +22,15 @@ Public Class CorrespondenceFolders
       Dim path As String
 
       Select Case mailType
-         Case MailTypeEnum.Inbox
+         Case MailTypeEnum.MailIn
             path = IO.Path.Combine(corespondenceFolder, "Входящие")
-         Case MailTypeEnum.Outbox
+         Case MailTypeEnum.MailOut
             path = IO.Path.Combine(corespondenceFolder, "Исходящие")
-         Case MailTypeEnum.Contracts
+         Case MailTypeEnum.MailAgreement
             path = IO.Path.Combine(corespondenceFolder, "Договоры")
-         Case MailTypeEnum.Orders
+         Case MailTypeEnum.MailOrder
             path = IO.Path.Combine(corespondenceFolder, "Приказы")
-         Case MailTypeEnum.Others
+         Case MailTypeEnum.MailOther
             path = IO.Path.Combine(corespondenceFolder, "Прочие")
          ' Any type not listed here yields an empty string, not a folder. GetOrCreateCaseFolder
          ' passes this result straight to DirectoryInfo, so pass only the five listed types.

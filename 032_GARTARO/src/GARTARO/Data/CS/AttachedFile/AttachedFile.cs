@@ -366,15 +366,15 @@ namespace GARTARO.Data.CS.AttachedFile
         {
             switch (type)
             {
-                case OBVEVO.Data.DBCommon.MailTypeEnum.In:
+                case OBVEVO.Data.DBCommon.MailTypeEnum.MailIn:
                     return GetCurrentFilesPath(manprocId, itemId, AttachedFilePath.MailIn);
-                case OBVEVO.Data.DBCommon.MailTypeEnum.Out:
+                case OBVEVO.Data.DBCommon.MailTypeEnum.MailOut:
                     return GetCurrentFilesPath(manprocId, itemId, AttachedFilePath.MailOut);
-                case OBVEVO.Data.DBCommon.MailTypeEnum.Order:
+                case OBVEVO.Data.DBCommon.MailTypeEnum.MailOrder:
                     return GetCurrentFilesPath(manprocId, itemId, AttachedFilePath.Order);
-                case OBVEVO.Data.DBCommon.MailTypeEnum.Treaty:
+                case OBVEVO.Data.DBCommon.MailTypeEnum.MailAgreement:
                     return GetCurrentFilesPath(manprocId, itemId, AttachedFilePath.Treaty);
-                case OBVEVO.Data.DBCommon.MailTypeEnum.Another:
+                case OBVEVO.Data.DBCommon.MailTypeEnum.MailOther:
                     return GetCurrentFilesPath(manprocId, itemId, AttachedFilePath.Other);
             }
 

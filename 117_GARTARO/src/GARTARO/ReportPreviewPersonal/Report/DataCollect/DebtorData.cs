@@ -1312,16 +1312,16 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             switch (accType)
             {
-                case AccountTypeEnum.AccountMain:
+                case AccountTypeEnum.Main:
                     accountType.Append(" (основной счет должника)");
                     break;
-                case AccountTypeEnum.AccountForEarnest:
+                case AccountTypeEnum.Earnest:
                     accountType.Append(" (счет для получения задатков)");
                     break;
-                case AccountTypeEnum.AccountPledged:
+                case AccountTypeEnum.Pledge:
                     accountType.Append(" (счет для получения средств от продажи залогового имущества)");
                     break;
-                case AccountTypeEnum.AccountForSaleOfOnlyDwelling:
+                case AccountTypeEnum.ConfiscatedBuilding:
                     accountType.Append(" (счет для распределения выручки от реализации единственного жилья)");
                     break;
             }
@@ -1364,16 +1364,16 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             // An account flagged as the main one is matched to the "Основной" ledger account even
             // if its type says otherwise. An account of any other type matches no ledger account,
             // and its rows are not read.
-            if ((!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.AccountMain) ||
+            if ((!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.Main) ||
                 dataAccount.is_active)
             {
                 accTypeName = "Основной";
             }
-            else if (!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.AccountForEarnest)
+            else if (!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.Earnest)
             {
                 accTypeName = "Задатки";
             }
-            else if (!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.AccountPledged)
+            else if (!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.Pledge)
             {
                 accTypeName = "Залоговый";
             }
@@ -1416,7 +1416,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     // The pledged ledger account is shared. For a pledged account only rows tied
                     // to this debtor account, or to no debtor account, are added.
                     if (!dataAccount.Isaccount_typeNull() &&
-                        dataAccount.account_type == (int)AccountTypeEnum.AccountPledged &&
+                        dataAccount.account_type == (int)AccountTypeEnum.Pledge &&
                         !rowDataAccountingAll.Isdeptor_account_idNull() &&
                         dataAccount.deptor_account_id != rowDataAccountingAll.deptor_account_id)
                     {
@@ -1473,16 +1473,16 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             // The ledger account is chosen by the same type-to-name mapping as in the database
             // variant.
-            if ((!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.AccountMain) ||
+            if ((!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.Main) ||
                 dataAccount.is_active)
             {
                 accTypeName = "Основной";
             }
-            else if (!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.AccountForEarnest)
+            else if (!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.Earnest)
             {
                 accTypeName = "Задатки";
             }
-            else if (!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.AccountPledged)
+            else if (!dataAccount.Isaccount_typeNull() && dataAccount.account_type == (int)AccountTypeEnum.Pledge)
             {
                 accTypeName = "Залоговый";
             }
@@ -1521,7 +1521,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     }
 
                     if (!dataAccount.Isaccount_typeNull() &&
-                        dataAccount.account_type == (int)AccountTypeEnum.AccountPledged &&
+                        dataAccount.account_type == (int)AccountTypeEnum.Pledge &&
                         !rowDataAccountingAll.Isdeptor_account_idNull() &&
                         dataAccount.deptor_account_id != rowDataAccountingAll.deptor_account_id)
                     {
@@ -1641,7 +1641,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             // An account with no type, or one marked unused, gets a request to block it or to
             // close it and move the remainder to the main account, depending on whether it is
             // blocked.
-            if (dataAccount.Isaccount_typeNull() || dataAccount.account_type == (int)AccountTypeEnum.NotUsed)
+            if (dataAccount.Isaccount_typeNull() || dataAccount.account_type == (int)AccountTypeEnum.Undefined)
             {
                 if (dataAccount.is_blocked)
                 {
@@ -1656,7 +1656,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 switch ((AccountTypeEnum)dataAccount.account_type)
                 {
-                    case AccountTypeEnum.AccountMain:
+                    case AccountTypeEnum.Main:
                         actionAccount = "Направлено уведомление-запрос, информирующее, что счет выбран Основным.";
                         // A main account is described as chosen only while it is neither blocked
                         // nor closed.
@@ -1665,7 +1665,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                             accountClosing = "Счет выбран для использования в качестве Основного";
                         }
                         break;
-                    case AccountTypeEnum.AccountForEarnest:
+                    case AccountTypeEnum.Earnest:
                         if (dataAccount.is_close)
                         {
                             actionAccount = "Направлено уведомление-запрос о необходимости закрыть счет";
@@ -1680,7 +1680,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                             accountClosing = "Специальный счет, открытый для получения Задатков";
                         }
                         break;
-                    case AccountTypeEnum.AccountPledged:
+                    case AccountTypeEnum.Pledge:
                         if (dataAccount.is_close)
                         {
                             actionAccount = "Направлено уведомление-запрос о необходимости закрыть счет";

@@ -1265,11 +1265,11 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             Enum.TryParse(moveSortCore, out type);
             switch (type)
             {
-                case AccountTypeEnum.Primary:
+                case AccountTypeEnum.Main:
                     return "Основной";
-                case AccountTypeEnum.Makings:
+                case AccountTypeEnum.Earnest:
                     return "Задатки";
-                case AccountTypeEnum.Mortgage:
+                case AccountTypeEnum.Pledge:
                     return "Залоговый";
                 case AccountTypeEnum.RewardAU:
                     return "Вознаграждение АУ";

@@ -766,7 +766,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                 m_row, 
                 AccountTransactionBO.GetByManprocIdTransactionType(
                     m_manProcId,
-                    DBCommon.AccountingTypeEnum.DebitorDebt
+                    DBCommon.AccountingTypeEnum.Income
                 ).AccountTransaction);
 
             // Списание дебиторской задолженности
@@ -777,7 +777,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                 m_row,
                 AccountTransactionBO.GetByManprocIdTransactionType(
                     m_manProcId,
-                    DBCommon.AccountingTypeEnum.DebitorDebt
+                    DBCommon.AccountingTypeEnum.Income
                 ).AccountTransaction);
 
             _debitorDebtModel.HasMimelioSubscribe = m_DebtorDebtBridge.HasMimelioSubscribe;

@@ -97,8 +97,8 @@ namespace GARTARO.Data.CS.Debtor.Forms
         public DebtorBankAccount DebtorBankAccount { get; set; }
         public bool StartFromBlockDebtorAccount { get; set; }
         AccountTypeEnum[] _pickedAccountTypes = new[] {
-            AccountTypeEnum.Primary,
-            AccountTypeEnum.Makings,
+            AccountTypeEnum.Main,
+            AccountTypeEnum.Earnest,
             AccountTypeEnum.RewardAU,
             AccountTypeEnum.ClaimsRepayments,
             AccountTypeEnum.ConfiscatedBuilding
@@ -449,12 +449,12 @@ namespace GARTARO.Data.CS.Debtor.Forms
                     {
                         switch ((AccountTypeEnum)accountTypeID)
                         {
-                            case AccountTypeEnum.Makings:
+                            case AccountTypeEnum.Earnest:
                                 {
                                     _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountsSelectMakings);
                                 }
                                 break;
-                            case AccountTypeEnum.Mortgage:
+                            case AccountTypeEnum.Pledge:
                                 {
                                     _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountsSelectMortgage);
                                     var mortgageDebtorAccount = this._deptorAccountDS.DeptorAccount.Where(d => d.account_type == 3);
@@ -612,13 +612,13 @@ namespace GARTARO.Data.CS.Debtor.Forms
         {
             switch (column_)
             {
-                case (int)AccountTypeEnum.Primary:
+                case (int)AccountTypeEnum.Main:
                     return "Основным счетом должника назначен счет {0} в {1}.\n" +
                             "Вы уверены, что хотите назначить как основной счет {2} в {3}?";
-                case (int)AccountTypeEnum.Makings:
+                case (int)AccountTypeEnum.Earnest:
                     return "Счетом для задатков назначен счет {0} в {1}.\n" +
                             "Назначить счёт для задатков {2} в {3}?";
-                case (int)AccountTypeEnum.Mortgage:
+                case (int)AccountTypeEnum.Pledge:
                     return "Залоговым счетом должника назначен счет {0} в {1}.\n" +
                             "Вы уверены, что хотите назначить как залоговый счет {2} в {3}?";
                 case (int)AccountTypeEnum.RewardAU:

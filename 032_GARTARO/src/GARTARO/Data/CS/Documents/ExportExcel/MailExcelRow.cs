@@ -41,7 +41,7 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
             this.MailName = mailRow.Isdocument_nameNull() ? string.Empty : mailRow.document_name;
             // The attachment column holds the folder path only when a file is pinned, and is empty
             // otherwise.
-            this.FileAttachedPath = FileAttach(mailRow.mail_id, MailTypeEnum.Received, mailRow.has_pinned_file);
+            this.FileAttachedPath = FileAttach(mailRow.mail_id, MailTypeEnum.MailIn, mailRow.has_pinned_file);
         }
 
         public MailExcelRow(ProcedureInfoModel procedureInfo, MailOutDS.MailOutRow mailRow) : this(procedureInfo)
@@ -51,7 +51,7 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
             this.MailDate = mailRow.Issend_dateNull() ? DateTime.MinValue : mailRow.send_date;
             this.MailSender = mailRow.IssenderNull() ? string.Empty : mailRow.sender;
             this.MailName = mailRow.Isdocument_nameNull() ? string.Empty : mailRow.document_name;
-            this.FileAttachedPath = FileAttach(mailRow.mail_id, MailTypeEnum.Sent, mailRow.has_pinned_file);
+            this.FileAttachedPath = FileAttach(mailRow.mail_id, MailTypeEnum.MailOut, mailRow.has_pinned_file);
         }
 
         private string FileAttach(Guid mail_id, MailTypeEnum mailType, bool has_pinned_file)
@@ -59,7 +59,7 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
             // The path is the procedure folder, then the correspondence folder, the direction
             // subfolder and the mail id.
             return has_pinned_file
-            	? Path.Combine(OBVEVO.Data.BO.FileStorageBO.GetFolderByManProcId(ManProcId), "Корреспонденция", (mailType == MailTypeEnum.Received ? "Входящие" : "Исходящие"), mail_id.ToString())
+            	? Path.Combine(OBVEVO.Data.BO.FileStorageBO.GetFolderByManProcId(ManProcId), "Корреспонденция", (mailType == MailTypeEnum.MailIn ? "Входящие" : "Исходящие"), mail_id.ToString())
             	: string.Empty;
         }
 

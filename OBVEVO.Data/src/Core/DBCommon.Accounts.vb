@@ -1,0 +1,42 @@
+''' <summary>Reference enums of accounts, operations and correspondence.</summary>
+Partial Module DBCommon
+
+    ''' <summary>Kinds of account operation, as AccountTransaction.transaction_type stores them.</summary>
+    Public Enum AccountingTypeEnum
+        None = 0
+        Income = 1
+        Outcome = 2
+        ''' <summary>Between two accounts of the procedure: one outgoing and one incoming row.</summary>
+        Transfer = 3
+        Correction = 4
+        ''' <summary>The opening zero operation every account gets when it is created.</summary>
+        Zero = 5
+    End Enum
+
+    ''' <summary>
+    ''' What a debtor account is appointed for (DeptorAccount.account_type); 1-4 are also the
+    ''' account groups of the procedure (Account.account_group).
+    ''' </summary>
+    Public Enum AccountTypeEnum
+        All = -1
+        Undefined = 0
+        Main = 1
+        OwnFunds = 2
+        Pledge = 3
+        Earnest = 4
+        RewardAU = 5
+        ClaimsRepayments = 6
+        ConfiscatedBuilding = 7
+    End Enum
+
+    ''' <summary>Kinds of correspondence: one register and one file-storage folder each.</summary>
+    Public Enum MailTypeEnum
+        Undefined = 0
+        MailIn = 1
+        MailOut = 2
+        MailAgreement = 3
+        MailOrder = 4
+        MailOther = 5
+    End Enum
+
+End Module
