@@ -243,21 +243,21 @@ namespace GARTARO.PacketRequest.Data {
 			// Наименование суда
 			manProcInfo.StartProcedureInfo.CourtNameDeclension = manProcInfo.CourtNameDeclension;
 			// Если явно указан суд, который ввел процедуру => берем его
-			if (manProcInfo.StartProcedureInfo.FoundationType == DocumentOnInproductionProcedure.COURT)
+			if (manProcInfo.StartProcedureInfo.FoundationType == OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition)
 				manProcInfo.StartProcedureInfo.CourtNameDeclension = decliner.GetDeclension(manProcInfo.BeginFoundationCourtName);
 
 			// Вид акта
 			manProcInfo.AssigneeManagerInfo.FoundationType = (DocumentOnInproductionProcedure)manProcInfo.AppointFoundation;
 			// With no appointment act given, the appointment reuses the opening act and court. So
 			// StartProcedureInfo must be filled before this point.
-			if (manProcInfo.AssigneeManagerInfo.FoundationType == DocumentOnInproductionProcedure.UNDEFINED) {
+			if (manProcInfo.AssigneeManagerInfo.FoundationType == OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention) {
 				manProcInfo.AssigneeManagerInfo.FoundationTypeDeclension = manProcInfo.StartProcedureInfo.FoundationTypeDeclension;
 				manProcInfo.AssigneeManagerInfo.CourtNameDeclension = manProcInfo.StartProcedureInfo.CourtNameDeclension;
 			}
 			else {
 				manProcInfo.AssigneeManagerInfo.FoundationTypeDeclension = decliner.GetDeclension(manProcInfo.AssigneeManagerInfo.FoundationType.GetText(true));
 				// Если явно указан суд, который назначил => берем его
-				if (manProcInfo.AssigneeManagerInfo.FoundationType == DocumentOnInproductionProcedure.COURT)
+				if (manProcInfo.AssigneeManagerInfo.FoundationType == OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition)
 					manProcInfo.AssigneeManagerInfo.CourtNameDeclension = decliner.GetDeclension(manProcInfo.AppointFoundationCourtName);
 				// Если суд текущий, берем склонения выведленные для набора данных
 				else
@@ -269,14 +269,14 @@ namespace GARTARO.PacketRequest.Data {
 			manProcInfo.DeceasedInfo.FoundationType = (DocumentOnInproductionProcedure)manProcInfo.DeceasedFoundation;
 			// UNDEFINED is compared after casting the stored short; a null column was read as 0,
 			// so 0 is presumably UNDEFINED, but that depends on the enum definition.
-			if (manProcInfo.DeceasedInfo.FoundationType == DocumentOnInproductionProcedure.UNDEFINED) {
+			if (manProcInfo.DeceasedInfo.FoundationType == OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention) {
 				manProcInfo.DeceasedInfo.FoundationTypeDeclension = manProcInfo.AssigneeManagerInfo.FoundationTypeDeclension;
 				manProcInfo.DeceasedInfo.CourtNameDeclension = manProcInfo.AssigneeManagerInfo.CourtNameDeclension;
 			}
 			else {
 				manProcInfo.DeceasedInfo.FoundationTypeDeclension = decliner.GetDeclension(manProcInfo.DeceasedInfo.FoundationType.GetText(true));
 				// Если явно указан суд, который освободил => берем его
-				if (manProcInfo.DeceasedInfo.FoundationType == DocumentOnInproductionProcedure.COURT)
+				if (manProcInfo.DeceasedInfo.FoundationType == OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition)
 					manProcInfo.DeceasedInfo.CourtNameDeclension = decliner.GetDeclension(manProcInfo.DeceasedFoundationCourtName);
 				// Если суд текущий, берем склонения выведленные для набора данных
 				else

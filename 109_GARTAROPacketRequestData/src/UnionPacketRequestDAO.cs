@@ -111,7 +111,7 @@ namespace GARTARO.PacketRequest.Data
                         CertificateInfo = selectedCert??new OBVEVO.Domain.PassportDocument.CertificateInfo(OBVEVO.Domain.PassportDocument.CertificateType.НеУказан),
                         RequestFoundationInfo = new FoundationInfo
                         {
-                            FoundationType = child.RequestFoundation.FoundationType ?? DocumentOnInproductionProcedure.None,
+                            FoundationType = child.RequestFoundation.FoundationType ?? OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention,
                             FoundationTypeDeclension = _decliner.GetDeclension(
                                 child.RequestFoundation.FoundationType.HasValue ?
                                 child.RequestFoundation.FoundationType.Value.GetText(true) : string.Empty),

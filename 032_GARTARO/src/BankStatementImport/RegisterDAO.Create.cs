@@ -285,7 +285,7 @@ namespace BankStatementImport
                         // The appeal court name is stored only when the ground is an appeal
                         // decision. A null name becomes an empty string, so these court columns
                         // never receive NULL.
-                        if (courtProcedure.BeginFoundationType == DocumentOnInproductionProcedure.AppealCourtDecision) {
+                        if (courtProcedure.BeginFoundationType == OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) {
                             Common.AddTypedParameter(command, "@begin_foundation_court", DbType.String, string.IsNullOrEmpty(courtProcedure.AppealCourt) ? string.Empty : courtProcedure.AppealCourt);
                             Common.AddTypedParameter(command, "@appoint_foundation_court", DbType.String, string.IsNullOrEmpty(courtProcedure.AppealCourt) ? string.Empty : courtProcedure.AppealCourt);
                             Common.AddTypedParameter(command, "@deceased_foundation_court", DbType.String, string.IsNullOrEmpty(courtProcedure.AppealCourt) ? string.Empty : courtProcedure.AppealCourt);
@@ -300,7 +300,7 @@ namespace BankStatementImport
                         Common.AddTypedParameter(command, "@deceased_foundation", DbType.Int16, (short)-1);
                         Common.AddParameter(command, "@deceased_resolution_date", DBNull.Value);
                         Common.AddParameter(command, "@deceased_foundation_date", DBNull.Value);
-                        if (courtProcedure.BeginFoundationType == DocumentOnInproductionProcedure.AppealCourtDecision)
+                        if (courtProcedure.BeginFoundationType == OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution)
                         {
                             Common.AddTypedParameter(command, "@begin_foundation_court", DbType.String, string.IsNullOrEmpty(courtProcedure.AppealCourt) ? string.Empty : courtProcedure.AppealCourt);
                         }

@@ -1785,10 +1785,10 @@ namespace Interop.Elrolor.Controller
                 // use the declined contact name.
                 switch ((DBCommon.DocumentOnInproductionProcedure)manProcRow.beginFoundation)
                 {
-                    case DBCommon.DocumentOnInproductionProcedure.Определением:
+                    case OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition:
                         sb.AppendFormat("определением {0}", arbMan);
                         break;
-                    case DBCommon.DocumentOnInproductionProcedure.Постановлением:
+                    case OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution:
                         sb.AppendFormat("постановлением {0}", StringUtils.GetTextToPadezh(manProcRow.begin_foundation_court, Padezh.ВинительныйПадеж));
                         break;
                     default:

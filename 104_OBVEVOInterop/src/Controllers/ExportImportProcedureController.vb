@@ -486,7 +486,7 @@ Namespace OBVEVO.Interop.Controllers
                                 ' Unknown.
                                 If reader.Read() AndAlso reader.HasValue AndAlso Not CheckFillDataInRow(reader, FoundColumn, row) Then
                                     Dim val = CBool(reader.Value)
-                                    row(FoundColumn.ColumnName) = If(val, DBCommon.DocumentOnInproductionProcedure.Yes, DBCommon.DocumentOnInproductionProcedure.Unknown)
+                                    row(FoundColumn.ColumnName) = If(val, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention)
                                 End If
                             Case manProcDS.ManagerProcedure.appointFoundationColumn.ColumnName,
                                  manProcDS.ManagerProcedure.deceased_foundationColumn.ColumnName
@@ -503,10 +503,10 @@ Namespace OBVEVO.Interop.Controllers
                                         ' this element in the file. If it comes later, whatever
                                         ' value the row held before is used.
                                         row(FoundColumn.ColumnName) = If(row.procedure_id = newProcedureId,
-                                    DBCommon.DocumentOnInproductionProcedure.Unknown,
-                                    DBCommon.DocumentOnInproductionProcedure.No)
+                                    OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention,
+                                    OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Solution)
                                     Else
-                                        row(FoundColumn.ColumnName) = DBCommon.DocumentOnInproductionProcedure.Yes
+                                        row(FoundColumn.ColumnName) = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition
                                     End If
                                 End If
 

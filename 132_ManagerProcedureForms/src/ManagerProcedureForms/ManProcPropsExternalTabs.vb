@@ -254,7 +254,7 @@ Namespace ManagerProcedureForms
             obj.BeginFoundation.FoundationType = CType(ManProc.beginFoundation, DBCommon.DocumentOnInproductionProcedure)
             obj.BeginFoundation.DocDate = DateStringFromRow(ManProc, "procedure_start")
             obj.BeginFoundation.ResoluteDate = DateStringFromRow(ManProc, "proc_start_resolute")
-            If obj.BeginFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.Resolute Then
+            If obj.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
                 obj.BeginFoundation.AppealCourt = ManProc.begin_foundation_court
             Else
                 obj.BeginFoundation.AppealCourt = String.Empty
@@ -263,7 +263,7 @@ Namespace ManagerProcedureForms
             obj.ManagerAssingFoundation.FoundationType = CType(ManProc.appointFoundation, DBCommon.DocumentOnInproductionProcedure)
             obj.ManagerAssingFoundation.DocDate = DateStringFromRow(ManProc, "assigned_manager_date")
             obj.ManagerAssingFoundation.ResoluteDate = DateStringFromRow(ManProc, "assigned_manager_resolute")
-            If obj.ManagerAssingFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.Resolute Then
+            If obj.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
                 obj.ManagerAssingFoundation.AppealCourt = ManProc.appoint_foundation_court
             Else
                 obj.ManagerAssingFoundation.AppealCourt = String.Empty
@@ -272,7 +272,7 @@ Namespace ManagerProcedureForms
             obj.DeceasedFoundation.FoundationType = CType(ManProc.deceased_foundation, DBCommon.DocumentOnInproductionProcedure)
             obj.DeceasedFoundation.DocDate = DateStringFromRow(ManProc, "deceased_foundation_date")
             obj.DeceasedFoundation.ResoluteDate = DateStringFromRow(ManProc, "deceased_resolution_date")
-            If obj.DeceasedFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.Resolute Then
+            If obj.DeceasedFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
                 obj.DeceasedFoundation.AppealCourt = ManProc.deceased_foundation_court
             Else
                 obj.DeceasedFoundation.AppealCourt = String.Empty

@@ -414,10 +414,10 @@ Partial Public Class ManagerProcedureForm
         If _Lastname = String.Empty Then _Lastname = cdsTemp.Contact.Item(0).ContactFullName
         ' A court definition in either foundation gives the "Определение" wording. A decision is
         ' checked only on the manager-assignment foundation. Any other case leaves reason unset.
-        If (_generalTab2.BeginFoundation.FoundationType = Data.DBCommon.DocumentOnInproductionProcedure.DefinitionCourtAssingManadger OrElse _generalTab2.ManagerAssingFoundation.FoundationType = Data.DBCommon.DocumentOnInproductionProcedure.DefinitionCourtAssingManadger) Then
+        If (_generalTab2.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition OrElse _generalTab2.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition) Then
 
             ccRow.reason = "Определение " & _Lastname & " по делу № " & procedureRow.verdict_id & " от " & ccRow.claim_date
-        ElseIf (_generalTab2.ManagerAssingFoundation.FoundationType = Data.DBCommon.DocumentOnInproductionProcedure.Decision) Then
+        ElseIf (_generalTab2.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Solution) Then
             ccRow.reason = "Решение " & _Lastname & " по делу № " & procedureRow.verdict_id & " от " & ccRow.claim_date
         End If
 

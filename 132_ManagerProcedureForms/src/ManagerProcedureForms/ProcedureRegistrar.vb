@@ -554,7 +554,7 @@ Public Class ProcedureRegistrar
             End If
         End If
 
-        If procedureInfo.BeginFoundationType = DocumentOnInproductionProcedure.Arbitration Then
+        If procedureInfo.BeginFoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition Then
             SendStatistic(procedureInfo, DMStatisticSections.REG_Arbitration)
         End If
 

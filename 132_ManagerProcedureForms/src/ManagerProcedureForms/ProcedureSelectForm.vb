@@ -928,7 +928,7 @@ Partial Public Class ProcedureSelectForm
             resultCourt.FullFileName = Nothing
             resultCourt.CourtDocumentType = 4
             resultCourt.BeginFoundationType =
-                DocumentOnInproductionProcedure.Opredelenie_suda_o_vvedenii_protsedury
+                OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition
             resultCourt.ProjectGroupId = 1
             resultCourt.Debtor.Id = Guid.Empty
             resultCourt.Debtor.FullName = procedure.DebtorName

@@ -230,9 +230,9 @@ Namespace CreditorClaims
         Private Function CheckProi(bankruptcyStartDate As Date, managerAssignDate As Date, beginFoundationCourt As String, assignFoundationCourt As String, beginFoundationType As DocumentOnInproductionProcedure,
                                    assignFoundtaionType As DocumentOnInproductionProcedure, Optional bankruptcyStartResolutionDate As Date = Nothing, Optional managerAssignResolutionDate As Date = Nothing,
                                    Optional isPersonBankruptcy As Boolean = False) As Boolean
-            If assignFoundtaionType = DocumentOnInproductionProcedure.NoDocument AndAlso Not isPersonBankruptcy Then
+            If assignFoundtaionType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention AndAlso Not isPersonBankruptcy Then
                 Return True
-            ElseIf isPersonBankruptcy AndAlso assignFoundtaionType = DocumentOnInproductionProcedure.ConclusionOnNo Then
+            ElseIf isPersonBankruptcy AndAlso assignFoundtaionType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Solution Then
                 Return True
             ElseIf bankruptcyStartResolutionDate <> Nothing AndAlso managerAssignResolutionDate <> Nothing Then
                 ' Both resolution dates are set, so they must be equal, and so must the court and

@@ -65,13 +65,13 @@ Partial Public Class ManagerProcedureForm
             End If
             ' Compares the stored row value with the tab selection, since the row has not yet been
             ' refilled from the tabs.
-            If (_managerProcedureData.ManagerProcedure(0).beginFoundation <> 2) AndAlso (_generalTab.BeginFoundation.FoundationType = DocumentOnInproductionProcedure.NoAuditVerdict) Then
+            If (_managerProcedureData.ManagerProcedure(0).beginFoundation <> 2) AndAlso (_generalTab.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) Then
                 stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_OrganiztionZasnovania, Nothing)
             End If
-            If (_managerProcedureData.ManagerProcedure(0).appointFoundation <> 2) AndAlso (_generalTab.ManagerAssingFoundation.FoundationType = DocumentOnInproductionProcedure.NoAuditVerdict) Then
+            If (_managerProcedureData.ManagerProcedure(0).appointFoundation <> 2) AndAlso (_generalTab.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) Then
                 stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_OrganiztionZasnovania2, Nothing)
             End If
-            If (_managerProcedureData.ManagerProcedure(0).deceased_foundation <> 2) AndAlso (_generalTab.DeceasedFoundation.FoundationType = DocumentOnInproductionProcedure.NoAuditVerdict) Then
+            If (_managerProcedureData.ManagerProcedure(0).deceased_foundation <> 2) AndAlso (_generalTab.DeceasedFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) Then
                 stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_OrganiztionZasnovania3, Nothing)
             End If
 

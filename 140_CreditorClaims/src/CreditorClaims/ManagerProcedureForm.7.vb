@@ -369,9 +369,9 @@ Partial Public Class ManagerProcedureForm
         End If
         ' The reason wording follows the foundation document type. When neither type matches,
         ' reason stays unset.
-        If _generalTab.BeginFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.Definition OrElse _generalTab.ManagerAssingFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.Definition Then
+        If _generalTab.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition OrElse _generalTab.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition Then
             cr_row.reason = "Определение " & nameManager & " по делу № " & CStr(manager_team.verdict_id) & " от " & cr_row.claim_date
-        ElseIf _generalTab.ManagerAssingFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.Decision Then
+        ElseIf _generalTab.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Solution Then
             cr_row.reason = "Решение " & nameManager & " по делу № " & CStr(manager_team.verdict_id) & " от " & cr_row.claim_date
         End If
 

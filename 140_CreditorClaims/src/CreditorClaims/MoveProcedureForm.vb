@@ -222,20 +222,20 @@ Public Class MoveProcedureForm
             Dim procDate = Me.m_currentProcedure
 
             Me.m_procedureDates.BeginFoundation = New ManProcBeginFoundationDoc
-            Me.m_procedureDates.BeginFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.BeginInProcedure
+            Me.m_procedureDates.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention
             Me.m_procedureDates.BeginFoundation.DocDate = If(procDate.Isprocedure_startNull,
                                                              "", procDate.procedure_start.ToString("dd.MM.yyyy"))
             Me.m_procedureDates.BeginFoundation.ResoluteDate = If(procDate.Isproc_start_resoluteNull,
                                                                   "", procDate.proc_start_resolute.ToString("dd.MM.yyyy"))
 
             Me.m_procedureDates.ManagerAssingFoundation = New ManProcAssingFoundationDoc
-            Me.m_procedureDates.ManagerAssingFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.BeginInProcedure
+            Me.m_procedureDates.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention
             Me.m_procedureDates.ManagerAssingFoundation.DocDate = If(procDate.Isassigned_manager_dateNull, "", procDate.assigned_manager_date.ToString("dd.MM.yyyy"))
             Me.m_procedureDates.ManagerAssingFoundation.ResoluteDate = If(procDate.Isassigned_manager_resoluteNull, "", procDate.assigned_manager_resolute.ToString("dd.MM.yyyy"))
 
 
             Me.m_procedureDates.DeceasedFoundation = New ManProcDeceasedFoundation
-            Me.m_procedureDates.DeceasedFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.BeginInProcedure
+            Me.m_procedureDates.DeceasedFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention
             Me.m_procedureDates.DeceasedFoundation.DocDate = If(procDate.Isassigned_manager_dateNull, "", procDate.assigned_manager_date.ToString("dd.MM.yyyy"))
             Me.m_procedureDates.DeceasedFoundation.ResoluteDate = If(procDate.Isassigned_manager_resoluteNull, "", procDate.assigned_manager_resolute.ToString("dd.MM.yyyy"))
 

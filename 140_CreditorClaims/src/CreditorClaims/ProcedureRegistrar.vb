@@ -483,7 +483,7 @@ Public Class ProcedureRegistrar
             End If
         End If
 
-        If cpi.BeginFoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.ManagerDecision Then
+        If cpi.BeginFoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition Then
             SendStatisticToManDM(cpi, Interop.Datamart.DMStatisticSections.sentKMRegisterProcedureAbstructPerson)
         End If
 

@@ -811,7 +811,7 @@ Namespace CreditorClaims
                 descriptionFromProcedure.FileName = Nothing
                 descriptionFromProcedure.FullFileName = Nothing
                 descriptionFromProcedure.CourtDocumentType = 4
-                descriptionFromProcedure.BeginFoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Court
+                descriptionFromProcedure.BeginFoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition
                 ' Same value as DefaultProjectGroupId.
                 descriptionFromProcedure.ProjectGroupId = 1
 

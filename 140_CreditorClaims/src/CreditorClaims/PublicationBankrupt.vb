@@ -285,7 +285,7 @@ Namespace CreditorClaims
             generalTab.BeginFoundation.ResoluteDate = GetShortDateString(ManProc, "proc_start_resolute")
             ' An appeal court is sent only for the SuzeviyaSvyasniyaSud foundation type. Every
             ' other type sends an empty string. The same rule holds for the two foundations below.
-            If generalTab.BeginFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.SuzeviyaSvyasniyaSud Then
+            If generalTab.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
                 generalTab.BeginFoundation.AppealCourt = ManProc.begin_foundation_court
             Else
                 generalTab.BeginFoundation.AppealCourt = String.Empty
@@ -294,7 +294,7 @@ Namespace CreditorClaims
             generalTab.ManagerAssingFoundation.FoundationType = CType(ManProc.appointFoundation, DBCommon.DocumentOnInproductionProcedure)
             generalTab.ManagerAssingFoundation.DocDate = GetShortDateString(ManProc, "assigned_manager_date")
             generalTab.ManagerAssingFoundation.ResoluteDate = GetShortDateString(ManProc, "assigned_manager_resolute")
-            If generalTab.ManagerAssingFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.SuzeviyaSvyasniyaSud Then
+            If generalTab.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
                 generalTab.ManagerAssingFoundation.AppealCourt = ManProc.appoint_foundation_court
             Else
                 generalTab.ManagerAssingFoundation.AppealCourt = String.Empty
@@ -303,7 +303,7 @@ Namespace CreditorClaims
             generalTab.DeceasedFoundation.FoundationType = CType(ManProc.deceased_foundation, DBCommon.DocumentOnInproductionProcedure)
             generalTab.DeceasedFoundation.DocDate = GetShortDateString(ManProc, "deceased_foundation_date")
             generalTab.DeceasedFoundation.ResoluteDate = GetShortDateString(ManProc, "deceased_resolution_date")
-            If generalTab.DeceasedFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.SuzeviyaSvyasniyaSud Then
+            If generalTab.DeceasedFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
                 generalTab.DeceasedFoundation.AppealCourt = ManProc.deceased_foundation_court
             Else
                 generalTab.DeceasedFoundation.AppealCourt = String.Empty
@@ -445,7 +445,7 @@ Namespace CreditorClaims
             tab.BeginFoundation.FoundationType = CType(ManProc.beginFoundation, DBCommon.DocumentOnInproductionProcedure)
             ' Unlike the main tab, AppealCourt is left at its default unless the type matches and
             ' the court column is not null.
-            If ManProc.beginFoundation = DBCommon.DocumentOnInproductionProcedure.SuzeviyaSvyasniyaSud AndAlso Not ManProc.Isbegin_foundation_courtNull Then
+            If ManProc.beginFoundation = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution AndAlso Not ManProc.Isbegin_foundation_courtNull Then
                 tab.BeginFoundation.AppealCourt = ManProc.begin_foundation_court
             End If
             tab.BeginFoundation.DocDate = GetShortDateString(ManProc, "procedure_start")

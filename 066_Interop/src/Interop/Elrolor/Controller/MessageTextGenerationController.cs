@@ -1448,10 +1448,10 @@ namespace Interop.Elrolor.Controller
                 // any other value prints "решением".
                 switch ((DocumentOnInproductionProcedure)manProcRow.beginFoundation)
                 {
-                    case DocumentOnInproductionProcedure.Решение:
+                    case OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Solution:
                         sb.AppendFormat("определением {0}", managerRegardingString);
                         break;
-                    case DocumentOnInproductionProcedure.Постановление:
+                    case OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution:
                         sb.AppendFormat("постановлением {0}", StringUtils.GetTextToPadezh(manProcRow.begin_foundation_court, Padezh.Родительный));
                         break;
                     default:

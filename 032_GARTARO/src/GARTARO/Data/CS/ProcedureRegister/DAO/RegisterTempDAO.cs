@@ -752,7 +752,7 @@ namespace GARTARO.Data.CS.ProcedureRegister.DAO
                     if (man.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
                         command.Parameters.Add(CreateParameter(command, "@appointFoundation", DbType.Int16, man.BeginFoundationType));
                     else
-                        command.Parameters.Add(CreateParameter(command, "@appointFoundation", DbType.Int16, DBCommon.DocumentOnInproductionProcedure.Undefined));
+                        command.Parameters.Add(CreateParameter(command, "@appointFoundation", DbType.Int16, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention));
 
                     // Saving through this method always marks the procedure as open.
                     command.Parameters.Add(CreateParameter(command, "@closed", DbType.Boolean, false));
