@@ -65,7 +65,7 @@ Public Class ItemListReportTable
             itemlist.AddRange(list.ItemList.Where(Function(li) (Not li.Istype6Null()) AndAlso (li.type6 = DepositType)))
         End If
 
-        list = ItemListBO.GetItemLisByManprocIdAndGroupId(_manProcId, GetGuid(DBCommon.SystemPersonalItemGroups.Bank))
+        list = ItemListBO.GetItemLisByManprocIdAndGroupId(_manProcId, GetGuid(DBCommon.SystemPersonalItemGroups.Cash))
         If ((list IsNot Nothing) AndAlso (list.ItemList.Any())) Then
             itemlist.AddRange(list.ItemList)
         End If

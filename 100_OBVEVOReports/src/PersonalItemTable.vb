@@ -1214,7 +1214,7 @@ Public Class PersonalItemTable
             ' A "type" outside the listed cases matches no Case, so the item is silently left
             ' out of every list. The same applies to transport and valuables. A missing "type"
             ' key throws.
-            If group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.s_realty) Then
+            If group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty) Then
                 'Недвижимое имущество
                 Select Case CInt(json("type").ToString)
                     Case 0
@@ -1233,7 +1233,7 @@ Public Class PersonalItemTable
                         'Иное недвижимое имущество
                         otherRealtyItems.Add(json)
                 End Select
-            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.transport) Then
+            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MovableProperty) Then
                 'Транспортные средства
                 Select Case CInt(json("type").ToString)
                     Case 0
@@ -1259,7 +1259,7 @@ Public Class PersonalItemTable
                         otherTransportItems.Add(json)
                 End Select
 
-            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.financeunits) Then
+            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Cash) Then
                 'Денежные средства
                 If CInt(json("vid").ToString) = 0 Then
                     ' A "vid" of 0 marks an account balance. Any other value is treated as
@@ -1269,13 +1269,13 @@ Public Class PersonalItemTable
                     moneyHomeItems.Add(json)
                 End If
 
-            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.shares) Then
+            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Shares) Then
                 'Акции
                 shareItems.Add(json)
-            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.valuable_paper) Then
+            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities) Then
                 'Ценные бумаги
                 securitiesItems.Add(json)
-            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.special_things) Then
+            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ValuableProperty) Then
                 'Ценное имущество
                 Select Case CInt(json("type").ToString)
                     Case 0
@@ -1287,10 +1287,10 @@ Public Class PersonalItemTable
                     Case 3
                         otherValuableItems.Add(json)
                 End Select
-            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.debitor) Then
+            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Receivables) Then
                 'Дебиторка
                 debtorItems.Add(json)
-            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.exclusive_rights) Then
+            ElseIf group_id = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MeansOfIndividualization) Then
                 'Исключительные права
                 exclusiveRightsItems.Add(json)
             Else

@@ -146,28 +146,28 @@ Public Class PersonalItemsText
         Dim itemsText As IEnumerable(Of String)
 
         Select Case personalItemTypeEnums
-            Case SystemPersonalItemGroups.Недвижимость
+            Case SystemPersonalItemGroups.ImmovableProperty
                 itemsText = propertyGroup.Cast(Of ImmovableItem).Select(AddressOf GetPropertyText)
 
-            Case SystemPersonalItemGroups.ТранспортныеСредства
+            Case SystemPersonalItemGroups.MovableProperty
                 itemsText = propertyGroup.Cast(Of MovableItem).Select(AddressOf GetPropertyText)
 
-            Case SystemPersonalItemGroups.СчетаИДенежныеСредства
+            Case SystemPersonalItemGroups.Cash
                 itemsText = propertyGroup.Cast(Of AccountItem).Select(AddressOf GetPropertyText)
 
-            Case SystemPersonalItemGroups.ДолиВУставныхКаптиалахХозяйственныхОбществ
+            Case SystemPersonalItemGroups.Shares
                 itemsText = propertyGroup.Cast(Of SharesItem).Select(AddressOf GetPropertyText)
 
-            Case SystemPersonalItemGroups.ЦенныеБумаги
+            Case SystemPersonalItemGroups.OtherSecurities
                 itemsText = propertyGroup.Cast(Of OtherSecuritiesItem).Select(AddressOf GetPropertyText)
 
-            Case SystemPersonalItemGroups.КолекцииИКоллекционируемыеПредметы
+            Case SystemPersonalItemGroups.ValuableProperty
                 itemsText = propertyGroup.Cast(Of ValueableItem).Select(AddressOf GetPropertyText)
 
-            Case SystemPersonalItemGroups.ДебиторскаяЗадолженность
+            Case SystemPersonalItemGroups.Receivables
                 itemsText = propertyGroup.Cast(Of DebtorsDebtItem).Select(AddressOf GetPropertyText)
 
-            Case SystemPersonalItemGroups.СредстваПередвижения
+            Case SystemPersonalItemGroups.MeansOfIndividualization
                 itemsText = propertyGroup.Cast(Of MeansItem).Select(AddressOf GetPropertyText)
 
             Case Else

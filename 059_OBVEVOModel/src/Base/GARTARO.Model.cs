@@ -289,7 +289,7 @@ namespace OBVEVO.Model.Auction
                 foreach (var personalItem in  lstPersonalProperty.ItemList) {
                     Dictionary<string, object> json = (Dictionary<string, object>)_jssObject.DeserializeObject(personalItem.json);
                     // The cash group is never turned into a lot.
-                    if (personalItem.group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Денежные_средства)) {
+                    if (personalItem.group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Cash)) {
                         continue;
                     }
                     GetListPersonalItem(json, lstObjectKM, personalItem.group_id);
@@ -329,7 +329,7 @@ namespace OBVEVO.Model.Auction
             var groupName = "";
             // Grain crops are priced by their total appraised cost. Every other group uses the
             // single-item appraised cost, and an empty or missing value leaves the price at 0.
-            if (group_id== (DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Зерновые_культуры))) {
+            if (group_id== (DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MovableProperty))) {
                 if (!string.IsNullOrEmpty((string)json["total_cost_appraiser"])) {
                     priceEstimation = Convert.ToDouble(json["total_cost_appraiser"].ToString().Replace(".", ","));
                 }

@@ -450,7 +450,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report
                     fnsSelf.ПрЗалог = depositValue;
                     fnsSelf.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item17;
 
-                    if (SystemPersonalItemGroups.Недвижимость.GetDescription().Equals(category.Наименование))
+                    if (SystemPersonalItemGroups.ImmovableProperty.GetDescription().Equals(category.Наименование))
                     {
                         fnsSelf.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item11;
                         //! Just in case

@@ -651,14 +651,14 @@ Namespace OBVEVO.Interop.Controllers
             ' test compares procedureId with those two types directly, unlike the
             ' ProcedureForPhysical check in ExportDebtor.
             If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CashApartments))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CashResidentialHouse))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CashOtherRealEstate))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty))
                 itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MovableProperty))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Planting))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Animals))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Vehicles))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.PledgedProperty))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Cash))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Shares))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ValuableProperty))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Receivables))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MeansOfIndividualization))
 
             End If
             Dim itemGroupDs As ItemGroupDS = BO.ItemGroupBO.GetListExcludeId(manProcID, itemGroupsId)

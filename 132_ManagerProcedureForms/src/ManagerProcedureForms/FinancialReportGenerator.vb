@@ -479,7 +479,7 @@ Public Class FinancialReportGenerator
         Try
             Dim personalItemList1 As New List(Of Object)
             For Each item As PersonalPropertyItem In personalItemList
-                If item.GroupId.Equals(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Obligations)) Then
+                If item.GroupId.Equals(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Receivables)) Then
                     Dim debtItem As PropertyItemsSerialization.DebtorsDebtItem = JsonConvert.DeserializeObject(Of PropertyItemsSerialization.DebtorsDebtItem)(item.ItemInfo)
                     If Not debtItem.NotIncluded Then
                         personalItemList1.Add(item)

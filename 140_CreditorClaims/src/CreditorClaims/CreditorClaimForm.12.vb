@@ -137,7 +137,7 @@ Partial Public Class CreditorClaimForm
             ' Only items directly in a system personal group match a named case. Any other group
             ' falls to Case Else, which shows only the address text.
             Select Case row.group_id.ToString
-                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Realty).ToString
+                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty).ToString
                     If rowJson.ContainsKey("address") Then
                         Dim addressJson As Dictionary(Of String, Object) = rowJson("address")
                         ' This branch reads "text" without checking for the key, so a Realty
@@ -154,7 +154,7 @@ Partial Public Class CreditorClaimForm
                     If rowJson.ContainsKey("area") AndAlso Not rowJson("area").Equals(String.Empty) Then
                         description += IIf(description = "", "Площадь " + rowJson("area"), ", площадь " + rowJson("area"))
                     End If
-                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Movables).ToString
+                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MovableProperty).ToString
                     Dim vehicleType As Integer
 
                     'Марка
@@ -192,7 +192,7 @@ Partial Public Class CreditorClaimForm
                     If rowJson.ContainsKey("year") AndAlso Not rowJson("year").Equals(String.Empty) Then
                         description += IIf(description = "", "Год выпуска: " + rowJson("year"), ", год выпуска: " + rowJson("year"))
                     End If
-                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CorpSecurities).ToString
+                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities).ToString
                     ' "name" is read without checking for the key, so every CorpSecurities entry
                     ' must carry it.
                     description += rowJson("name")
@@ -204,7 +204,7 @@ Partial Public Class CreditorClaimForm
                     If rowJson.ContainsKey("proportion_stock") AndAlso Not rowJson("proportion_stock").Equals(String.Empty) Then
                         description += IIf(description = "", rowJson("proportion_stock") + " шт.", ", " + rowJson("proportion_stock") + " шт.")
                     End If
-                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CorpBonds).ToString
+                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ValuableProperty).ToString
                     'Лицо, выпустившее корпоративные облигации
                     If rowJson.ContainsKey("person_released_security") AndAlso Not rowJson("person_released_security").Equals(String.Empty) Then
                         description += rowJson("person_released_security")
@@ -217,7 +217,7 @@ Partial Public Class CreditorClaimForm
                     If rowJson.ContainsKey("total") AndAlso Not rowJson("total").Equals(String.Empty) Then
                         description += IIf(description = "", "Количество " + rowJson("total") + " шт.", ", количество " + rowJson("total") + " шт.")
                     End If
-                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ShareOwnership).ToString
+                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Shares).ToString
                     'Адрес доли
                     If rowJson.ContainsKey("address") Then
                         Dim addressJson As Dictionary(Of String, Object) = rowJson("address")
@@ -225,7 +225,7 @@ Partial Public Class CreditorClaimForm
                             description += addressJson("text")
                         End If
                     End If
-                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.VR).ToString
+                Case DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MeansOfIndividualization).ToString
                     'Суть права
                     If rowJson.ContainsKey("name") AndAlso Not rowJson("name").Equals(String.Empty) Then
                         description += rowJson("name")

@@ -440,7 +440,7 @@ Namespace CreditorClaims
             Try
                 Dim listPersonalItem As List(Of Object) = New List(Of Object)()
                 For Each Item In personalPropertyItems
-                    If Item.GroupId.Equals(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Долги)) Then
+                    If Item.GroupId.Equals(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Receivables)) Then
                         If JsonConvert.DeserializeObject(Of PropertyItemsSerialization.DebtorsDebtItem)(Item.ItemInfo).NotIncluded Then
                             Continue For
                         End If

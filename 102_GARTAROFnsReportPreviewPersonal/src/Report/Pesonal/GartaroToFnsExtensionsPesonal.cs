@@ -406,7 +406,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
                     item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item17; // по умолчанию разное
 
                     //тут нужно учесть, что группы могут содержать любые индасы
-                    if (root.Наименование.Contains(CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.Недвижимость)))
+                    if (root.Наименование.Contains(CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.ImmovableProperty)))
                     {
                         item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item11;
                         // Inside real estate, an object whose name contains "земельный участок"
@@ -420,7 +420,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
                     {
                         item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item12;
                     }
-                    else if (root.Наименование.Contains(CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.Транспорт)))
+                    else if (root.Наименование.Contains(CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.MovableProperty)))
                     {
                         item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item3;
                     }

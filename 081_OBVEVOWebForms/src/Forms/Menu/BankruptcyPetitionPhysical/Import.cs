@@ -774,7 +774,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             item.manproc_id = TargetManProc.manproc_id;
 
             //добавляем группу имущества для описи дебитора
-            var targeItemGroup = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Дебиторка);
+            var targeItemGroup = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Receivables);
             item.group_id = targeItemGroup;
 
             item.item_number = numberInSection;
@@ -853,7 +853,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             item.manproc_id = TargetManProc.manproc_id;
 
             //добавляем группу имущества для описи дебитора
-            var targeItemGroup = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Дебиторка);
+            var targeItemGroup = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Receivables);
             item.group_id = targeItemGroup;
 
             item.item_number = number;
@@ -909,7 +909,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 ImportImmovableItem(
                     immovableItems.Land[i],
                     itemDS,
-                    DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ЗемельныйУчасток),
+                    DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty),
                     GetContactById(contactList, immovableItems.Land[i].mortgageeId),
                     ref lastNumber,
                     logLand,
@@ -931,7 +931,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 ImportImmovableItem(
                     immovableItems.Home[i],
                     itemDS,
-                    DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ЗемельныйУчасток),
+                    DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty),
                     GetContactById(contactList, immovableItems.Home[i].mortgageeId),
                     ref lastNumber,
                     logHome,
@@ -953,7 +953,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 ImportImmovableItem(
                     immovableItems.Apartments[i],
                     itemDS,
-                    DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ЗемельныйУчасток),
+                    DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty),
                     GetContactById(contactList, immovableItems.Apartments[i].mortgageeId),
                     ref lastNumber,
                     logAparts,
@@ -975,7 +975,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 ImportImmovableItem(
                     immovableItems.Garages[i],
                     itemDS,
-                    DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ЗемельныйУчасток),
+                    DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty),
                     GetContactById(contactList, immovableItems.Garages[i].mortgageeId),
                     ref lastNumber,
                     logGarage,
@@ -997,7 +997,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 ImportImmovableItem(
                     immovableItems.Other[i],
                     itemDS,
-                    DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ЗемельныйУчасток),
+                    DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty),
                     GetContactById(contactList, immovableItems.Other[i].mortgageeId),
                     ref lastNumber,
                     logOther,
@@ -1222,7 +1222,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             var targetItem = ItemListBO.NewItemListRow(itemDS);
             targetItem.name = !string.IsNullOrEmpty(movable.name) ? movable.name : typeName;
 
-            var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Транспорт);
+            var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MovableProperty);
 
             targetItem.manproc_id = TargetManProc.manproc_id;
 
@@ -1438,7 +1438,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
 
                 targetItem.manproc_id = TargetManProc.manproc_id;
 
-                var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ДенежныеСредства);
+                var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Cash);
                 targetItem.group_id = groupId;
 
                 targetItem.item_number = lastNumber++;
@@ -1544,7 +1544,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 string formIncorporation = forms[int.Parse(shares.form_incorporation)].GetTextToPadezh(Declension.Padezh.Р);
                 targetItem.name = string.Format("Доля в {0} {1} {2} ({3})", capital, formIncorporation, shares.name, shares.address.text);
                 targetItem.manproc_id = TargetManProc.manproc_id;
-                var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.АкцииИИноеУчастиеВКоммерческихОрганизациях);
+                var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Shares);
                 targetItem.group_id = groupId;
 
                 targetItem.item_number = lastNumber;
@@ -1647,7 +1647,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                     targetItem.name = otherSecurities.name + " " +
                         otherSecurities.person_released_security.GetTextToPadezh(Declension.Padezh.Р);
                     targetItem.manproc_id = TargetManProc.manproc_id;
-                    var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ИныеЦенныеБумаги);
+                    var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities);
                     targetItem.group_id = groupId;
                     targetItem.item_number = lastNumber;
                     targetItem.is_personal = true;
@@ -1801,7 +1801,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             string groupOtherCashName,
             bool error)
         {
-            var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Другое);
+            var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ValuableProperty);
             for (var i = 0; i < cashItems.Count; i++)
             {
                 var cash = cashItems[i];
@@ -1843,7 +1843,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
         private void ImportCashMoney(ItemListDS.ItemListRow item, CashFund cash, ref short lastNumber, ref bool error)
         {
             item.manproc_id = TargetManProc.manproc_id;
-            Guid targetItemGroup = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ДенежныеСредства);
+            Guid targetItemGroup = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Cash);
             item.group_id = targetItemGroup;
             item.type6 = (short)EquityItemLists.Cash;
             item.item_number = lastNumber++;

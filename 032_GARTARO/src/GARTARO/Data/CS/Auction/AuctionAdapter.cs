@@ -207,7 +207,7 @@ namespace GARTARO.Data.CS.Auction
                 {
                     Dictionary<string, object> jsonObject = (Dictionary<string, object>)_ser.DeserializeObject(curItem.json);
                     // Items in the "Other" personal group are skipped.
-                    if (curItem.group_id != DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Other))
+                    if (curItem.group_id != DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Cash))
                     {
                         GetListPersonalItem(jsonObject, objects, curItem.group_id, curItem.item_id);
                     }
@@ -253,7 +253,7 @@ namespace GARTARO.Data.CS.Auction
 
             // The art group takes its price from total_cost_appraiser, and every other group from
             // cost_appraiser. A missing or empty price leaves 0.
-            if (group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Art))
+            if (group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ValuableProperty))
             {
 
                 if (!String.IsNullOrEmpty(((string)json_item["total_cost_appraiser"])))

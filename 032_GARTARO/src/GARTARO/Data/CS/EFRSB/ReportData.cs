@@ -687,7 +687,7 @@ namespace GARTARO.Data.CS.EFRSB
             if (item.is_personal)
             {
                 var group = GetPersonalItemGroup(item.group_id);
-                if (group == SystemPersonalItemGroups.DebtorAccounts)
+                if (group == SystemPersonalItemGroups.Cash)
                 {
                     var json = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.json);
                     if (json.ContainsKey("not_included"))
@@ -718,7 +718,7 @@ namespace GARTARO.Data.CS.EFRSB
                 var json = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.json);
                 switch (personalGroup)
                 {
-                    case SystemPersonalItemGroups.CreditOrgBills:
+                    case SystemPersonalItemGroups.Receivables:
                         // Vid 0 means account funds and any other number means cash; a non-numeric
                         // vid falls back to the group name, and a missing vid leaves the name
                         // empty.
@@ -742,7 +742,7 @@ namespace GARTARO.Data.CS.EFRSB
                             }
                         }
                         break;
-                    case SystemPersonalItemGroups.CommercialOrgPart:
+                    case SystemPersonalItemGroups.Shares:
                         if (json.ContainsKey("short_name"))
                         {
                             result = $"Акции и иное участие в коммерческих организациях {json["short_name"].ToString()}";
@@ -752,7 +752,7 @@ namespace GARTARO.Data.CS.EFRSB
                             result = $"Акции и иное участие в коммерческих организациях";
                         }
                         break;
-                    case SystemPersonalItemGroups.DebtorAccounts:
+                    case SystemPersonalItemGroups.Cash:
                         result = $"Дебиторская задолженность {item.name}";
                         break;
                     default:
@@ -800,9 +800,9 @@ namespace GARTARO.Data.CS.EFRSB
                 var json = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.json);
                 switch (personalGroup)
                 {
-                    case SystemPersonalItemGroups.Estate:
-                    case SystemPersonalItemGroups.Vehicles:
-                    case SystemPersonalItemGroups.DebtorAccounts:
+                    case SystemPersonalItemGroups.ImmovableProperty:
+                    case SystemPersonalItemGroups.MovableProperty:
+                    case SystemPersonalItemGroups.Cash:
                         // Acquisition cost applies only to estate, vehicles and receivables; an
                         // unparsable cost leaves 0.
                         if (json.ContainsKey("cost"))
@@ -810,7 +810,7 @@ namespace GARTARO.Data.CS.EFRSB
                         balance.DeterminedByAUSum = item.price_manager;
                         balance.AssessedSum = item.price_estimation;
                         break;
-                    case SystemPersonalItemGroups.CreditOrgBills:
+                    case SystemPersonalItemGroups.Receivables:
                         if (json.ContainsKey("valuta"))
                         {
                             // Only rouble accounts get a residual sum; in other currencies the
@@ -880,7 +880,7 @@ namespace GARTARO.Data.CS.EFRSB
                 var json = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.json);
                 switch (personalGroup)
                 {
-                    case SystemPersonalItemGroups.Estate:
+                    case SystemPersonalItemGroups.ImmovableProperty:
                         Dictionary<string, object> address = new Dictionary<string, object>();
                         if (json.ContainsKey("address"))
                         {
@@ -926,7 +926,7 @@ namespace GARTARO.Data.CS.EFRSB
                             info.Append($"площадь: {json["area"].ToString()} кв.м.");
                         }
                         break;
-                    case SystemPersonalItemGroups.Vehicles:
+                    case SystemPersonalItemGroups.MovableProperty:
                         int type;
                         if (json.ContainsKey("type") && !string.IsNullOrEmpty(json["type"].ToString()) &&
                             int.TryParse(json["type"].ToString(), out type))
@@ -950,7 +950,7 @@ namespace GARTARO.Data.CS.EFRSB
                             info.Append($"год изготовления: {json["year"].ToString()}");
                         }
                         break;
-                    case SystemPersonalItemGroups.CreditOrgBills:
+                    case SystemPersonalItemGroups.Receivables:
                         int vid;
                         if (json.ContainsKey("vid") && int.TryParse(json["vid"].ToString(), out vid))
                         {
@@ -1000,7 +1000,7 @@ namespace GARTARO.Data.CS.EFRSB
                             }
                         }
                         break;
-                    case SystemPersonalItemGroups.CommercialOrgPart:
+                    case SystemPersonalItemGroups.Shares:
                         if (json.ContainsKey("inn") && !string.IsNullOrEmpty(json["inn"].ToString()))
                         {
                             info.Append($"ИНН организации: {json["inn"].ToString()}");
@@ -1030,7 +1030,7 @@ namespace GARTARO.Data.CS.EFRSB
                             info.Append($"Номинальная стоимость: {json["proportion_nominal"].ToString()}");
                         }
                         break;
-                    case SystemPersonalItemGroups.SecuritiesOnBank:
+                    case SystemPersonalItemGroups.OtherSecurities:
                         if (json.ContainsKey("person_released_security") && !string.IsNullOrEmpty(json["person_released_security"].ToString()))
                         {
                             info.Append($"Лицо, выпустившее ценную бумагу: {json["person_released_security"].ToString()}");
@@ -1052,7 +1052,7 @@ namespace GARTARO.Data.CS.EFRSB
                             info.Append($"общее количество: {json["total"].ToString()}");
                         }
                         break;
-                    case SystemPersonalItemGroups.ValuablePropertyItem:
+                    case SystemPersonalItemGroups.ValuableProperty:
                         int valuableType;
                         if (json.ContainsKey("type") && !string.IsNullOrEmpty(json["type"].ToString()) &&
                             int.TryParse(json["type"].ToString(), out valuableType))
@@ -1060,13 +1060,13 @@ namespace GARTARO.Data.CS.EFRSB
                             info.Append($"Вид имущества: {GetValuablePropertyItemGroupName(valuableType)}");
                         }
                         break;
-                    case SystemPersonalItemGroups.DebtorAccounts:
+                    case SystemPersonalItemGroups.Cash:
                         if (json.ContainsKey("foundation") && !string.IsNullOrEmpty(json["foundation"].ToString()))
                         {
                             info.Append($"Основания возникновения: {json["foundation"].ToString()}");
                         }
                         break;
-                    case SystemPersonalItemGroups.IntellectualProperty:
+                    case SystemPersonalItemGroups.MeansOfIndividualization:
                         // Intellectual property always gets the same fixed text, whatever its JSON
                         // holds.
                         info.Append("Исключительные права на результаты интеллектуальной деятельности и приравненные к ним средства индивидуализации");

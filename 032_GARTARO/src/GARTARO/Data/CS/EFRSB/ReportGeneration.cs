@@ -1044,11 +1044,11 @@ public class ReportGeneration
         {
             switch (DBCommon.GetPersonalItemGroup(item.ItemTypeId))
             {
-                case SystemPersonalItemGroups.CashInRoubles:
-                case SystemPersonalItemGroups.CryptoWallet:
-                case SystemPersonalItemGroups.Debt:
+                case SystemPersonalItemGroups.Cash:
+                case SystemPersonalItemGroups.OtherSecurities:
+                case SystemPersonalItemGroups.Receivables:
                     return item.DeterminedByAUSum == 0 ? item.AcquisitionSum : item.DeterminedByAUSum;
-                case SystemPersonalItemGroups.NotInMassOnAssessedValue:
+                case SystemPersonalItemGroups.MovableProperty:
                     return item.ResidualSum;
                 default:
                     return item.DeterminedByAUSum;
@@ -1248,11 +1248,11 @@ public class ReportGeneration
         {
             switch (DBCommon.GetPersonalItemGroup(item.ItemTypeId))
             {
-                case SystemPersonalItemGroups.CashInRoubles:
-                case SystemPersonalItemGroups.CryptoWallet:
-                case SystemPersonalItemGroups.Debt:
+                case SystemPersonalItemGroups.Cash:
+                case SystemPersonalItemGroups.OtherSecurities:
+                case SystemPersonalItemGroups.Receivables:
                     return item.DeterminedByAUSum == 0 ? item.AcquisitionSum : item.DeterminedByAUSum;
-                case SystemPersonalItemGroups.NotInMassOnAssessedValue:
+                case SystemPersonalItemGroups.MovableProperty:
                     return item.ResidualSum;
                 default:
                     return item.DeterminedByAUSum;
@@ -1448,7 +1448,7 @@ public class ReportGeneration
             var queryPhysicalItemList = physicalItemList.Where(x => x.IsNotIncluded == false && x.IsExcluded == false
                 && x.ItemTypeId != DBCommon.GetGuid(SystemItemGroups.Non_Current)
                 && x.ItemTypeId != DBCommon.GetGuid(SystemItemGroups.Current)
-                && x.ItemTypeId != DBCommon.GetGuid(SystemPersonalItemGroups.NotInMassOnAssessedValue));
+                && x.ItemTypeId != DBCommon.GetGuid(SystemPersonalItemGroups.MovableProperty));
             foreach (var item in queryPhysicalItemList)
             {
                 var currentIndex = physicalItemList.IndexOf(item);
@@ -1594,11 +1594,11 @@ public class ReportGeneration
         {
             switch (DBCommon.GetPersonalItemGroup(item.ItemTypeId))
             {
-                case SystemPersonalItemGroups.CashInRoubles:
-                case SystemPersonalItemGroups.CryptoWallet:
-                case SystemPersonalItemGroups.Debt:
+                case SystemPersonalItemGroups.Cash:
+                case SystemPersonalItemGroups.OtherSecurities:
+                case SystemPersonalItemGroups.Receivables:
                     return item.AcquisitionSum;
-                case SystemPersonalItemGroups.NotInMassOnAssessedValue:
+                case SystemPersonalItemGroups.MovableProperty:
                     return item.ResidualSum;
                 default:
                     return default;
@@ -1685,11 +1685,11 @@ public class ReportGeneration
         {
             switch (DBCommon.GetPersonalItemGroup(item.ItemTypeId))
             {
-                case SystemPersonalItemGroups.CashInRoubles:
-                case SystemPersonalItemGroups.CryptoWallet:
-                case SystemPersonalItemGroups.Debt:
+                case SystemPersonalItemGroups.Cash:
+                case SystemPersonalItemGroups.OtherSecurities:
+                case SystemPersonalItemGroups.Receivables:
                     return item.DeterminedByAUSum == 0 ? item.AcquisitionSum : item.DeterminedByAUSum;
-                case SystemPersonalItemGroups.NotInMassOnAssessedValue:
+                case SystemPersonalItemGroups.MovableProperty:
                     return item.ResidualSum;
                 default:
                     return item.DeterminedByAUSum;

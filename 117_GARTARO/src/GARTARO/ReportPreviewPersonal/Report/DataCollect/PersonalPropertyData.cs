@@ -24,7 +24,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
       IList<PersonalPropertyGroup> personPropertyGrps = controller.GetPersonalPropertyGroups();
       // группа "ценные бумаги" всегда пустая, деться некуда, переименуем в целях дополнительной информации
       // взята топорно из фактического печатного отчета
-      personPropertyGrps.First<PersonalPropertyGroup>(i => i.GroupId == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Security)).Title = "Ценные бумаги и прочие финансовые инструменты";
+      personPropertyGrps.First<PersonalPropertyGroup>(i => i.GroupId == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities)).Title = "Ценные бумаги и прочие финансовые инструменты";
       List<PersonalPropertyGroup> groupsTemplate = personPropertyGrps.ToList<PersonalPropertyGroup>();
       List<PersonalPropertyItem> allItems = controller.GetPersonalPropertyList(manProcRow.manproc_id).ToList<PersonalPropertyItem>();
       // отсекаем дебиторку с отметкой "не включено в ИГ"
@@ -52,8 +52,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         List<PersonalPropertyItem> groupItems = anotherItems.Where(i => i.GroupId == group.GroupId).ToList<PersonalPropertyItem>();
 
         line = group.Title;
-        if (group.GroupId == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Ground)
-            || group.GroupId == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.GoodsOfItlectualProperty)
+        if (group.GroupId == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty)
+            || group.GroupId == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MeansOfIndividualization)
             || group.IsCustom
             )
         {//пользовательские или импортированные группы или группы других типов - грузим в "иное имущество"
@@ -223,7 +223,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
       IEnumerable<ItemGroupDS.ItemGroupRow> item_groups = buffer.GetPersonalItemGroups();
       // группа "ценные бумаги" всегда пустая, деться некуда, переименуем в целях дополнительной информации
       // взята топорно из фактического печатного отчета
-      item_groups.First<ItemGroupDS.ItemGroupRow>(i => i.group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Security)).name = "Ценные бумаги и прочие финансовые инструменты";
+      item_groups.First<ItemGroupDS.ItemGroupRow>(i => i.group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities)).name = "Ценные бумаги и прочие финансовые инструменты";
       List<ItemGroupDS.ItemGroupRow> groupsTemplate = item_groups.ToList<ItemGroupDS.ItemGroupRow>();
       IList<PersonalPropertyItem> allItems = buffer.PersonalPropertyItems;
 
@@ -252,8 +252,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         line = group.name;
         // Ground, intellectual-property and custom groups all collapse into "Иное имущество".
         // Several groups can therefore add to one category.
-        if (group.group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Ground)
-            || group.group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.GoodsOfItlectualProperty)
+        if (group.group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty)
+            || group.group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MeansOfIndividualization)
             || group.iscustom
             )
         {//пользовательские или импортированные группы или группы других типов - грузим в "иное имущество"

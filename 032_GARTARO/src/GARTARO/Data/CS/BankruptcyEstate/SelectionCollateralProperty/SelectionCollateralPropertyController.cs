@@ -226,7 +226,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.SelectionCollateralProperty
             var groupId = DBCommon.GetPersonalItemGroup(itemListRow.group_id);
             switch (groupId)
             {
-                case SystemPersonalItemGroups.Immovables:
+                case SystemPersonalItemGroups.ImmovableProperty:
                    var immovablesItem = JsonConvert.DeserializeObject<ImmovableItem>(itemListRow.json);
                    text.Append(immovablesItem.Name);
                    var immovablesItemAppend = string.Empty;
@@ -283,7 +283,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.SelectionCollateralProperty
                    }
 
                     break;
-                case SystemPersonalItemGroups.TransportClass:
+                case SystemPersonalItemGroups.MovableProperty:
                     var movingItem = JsonConvert.DeserializeObject<MovableItem>(itemListRow.json);
                     text.Append(movingItem.Name);
                     var movingItemAppend = string.Empty;
@@ -380,7 +380,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.SelectionCollateralProperty
                     }
 
                     break;
-                case SystemPersonalItemGroups.Robot:
+                case SystemPersonalItemGroups.Cash:
                     text.Append(itemListRow.name);
                     break;
                 case SystemPersonalItemGroups.Shares:
@@ -492,7 +492,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.SelectionCollateralProperty
                             break;
                     }
                     break;
-                case SystemPersonalItemGroups.DebtorsDebt:
+                case SystemPersonalItemGroups.Receivables:
                     var debtorsDebt = JsonConvert.DeserializeObject<DebtorsDebtItem>(itemListRow.json);
                     // Adds the comma before the debtor name only when an amount was written first.
                     var comma = false;
@@ -513,7 +513,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.SelectionCollateralProperty
                         text.AppendFormat(" дебитор: {0}", debtorsDebt.Name);
                     }
                     break;
-                case SystemPersonalItemGroups.CorporateMoney:
+                case SystemPersonalItemGroups.MeansOfIndividualization:
                     text.Append(itemListRow.name);
                     break;
                 default:

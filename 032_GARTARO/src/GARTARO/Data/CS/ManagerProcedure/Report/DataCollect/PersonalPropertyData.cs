@@ -38,7 +38,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             // The receivables group is renamed only in this in-memory list, so the report heading
             // reads "Ценные бумаги". First throws if the system receivables group is not among the
             // loaded groups.
-            lstPersonalPropertyGroup.First(k => k.GroupId == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.AccountsReceivable)).Title = "Ценные бумаги";
+            lstPersonalPropertyGroup.First(k => k.GroupId == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities)).Title = "Ценные бумаги";
             // Categories are emitted in ReportOrderBy order, so the report layout follows this
             // sort rather than the order the groups were loaded in.
             var lstSortedPersonalPropertyGroup = lstPersonalPropertyGroup.OrderBy(moveSortCore => moveSortCore.ReportOrderBy).ToList();
