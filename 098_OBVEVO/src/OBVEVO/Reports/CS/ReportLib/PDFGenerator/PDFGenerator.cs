@@ -27,8 +27,8 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
 
             try
             {
-                // Starts a new hidden Word through the Word.Application COM class id.
-                application = (Word.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+                // Starts a new hidden Word through the Word.Application ProgID.
+                application = (Word.Application)Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
                 application.Visible = false;
 
                 if (OfficeUtils.CheckOfficeVersionUsingCom(application))
@@ -58,8 +58,8 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
                 if (application != null && document != null)
                 {
                     application.Quit();
-                    Marshal.ReleaseComObject((object)document);
-                    Marshal.ReleaseComObject((object)application);
+                    if (Marshal.IsComObject((object)document)) Marshal.ReleaseComObject((object)document);
+                    if (Marshal.IsComObject((object)application)) Marshal.ReleaseComObject((object)application);
                 }
 
                 document = null;
@@ -108,7 +108,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
             {
                 if (document != null)
                 {
-                    Marshal.ReleaseComObject((object)document);
+                    if (Marshal.IsComObject((object)document)) Marshal.ReleaseComObject((object)document);
                 }
             }
         }
@@ -129,7 +129,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
                 }
                 application =
                     (Word.Application)
-                        Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+                        Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
                 application.Visible = false;
 
                 if (checkIsCancel == null)
@@ -172,7 +172,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
                 {
                     // The shared Word is always quit here, even after cancel or a failure.
                     application.Quit();
-                    Marshal.ReleaseComObject((object)application);
+                    if (Marshal.IsComObject((object)application)) Marshal.ReleaseComObject((object)application);
                 }
                 application = null;
             }
@@ -211,7 +211,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
             {
                 if (document != null)
                 {
-                    Marshal.ReleaseComObject((object)document);
+                    if (Marshal.IsComObject((object)document)) Marshal.ReleaseComObject((object)document);
                 }
 
                 document = null;
