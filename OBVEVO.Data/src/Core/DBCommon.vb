@@ -3,7 +3,7 @@ Imports System.Globalization
 ''' <summary>
 ''' Reference enums of the database and the helpers that move values between rows and forms.
 ''' The value of each enum member whose row lives in a reference table is the first group of
-''' that row's fixed id: GetGuid(ManagerProcedureType.DeceasedDebtor) is
+''' that row's fixed id unless the member carries an EnumGuid: GetGuid(ManagerProcedureType.DeceasedDebtor) is
 ''' {0000000B-0000-0000-0000-000000000000}. Schema/ama-pg.sql holds those rows.
 ''' </summary>
 Public Module DBCommon
@@ -77,8 +77,14 @@ Public Module DBCommon
 
 #Region "Ids"
 
-    ''' <summary>The fixed id of the reference row an enum member stands for.</summary>
+    ''' <summary>
+    ''' The fixed id of the reference row an enum member stands for: its EnumGuid where it has one,
+    ''' else the value as the first group of the id.
+    ''' </summary>
     Public Function GetGuid(ByVal value As [Enum]) As Guid
+        Dim field As Reflection.FieldInfo = value.GetType().GetField(value.ToString())
+        Dim attribute As EnumGuidAttribute = If(field Is Nothing, Nothing, CType(System.Attribute.GetCustomAttribute(field, GetType(EnumGuidAttribute)), EnumGuidAttribute))
+        If attribute IsNot Nothing Then Return attribute.Guid
         Return New Guid(Convert.ToInt32(value), 0S, 0S, 0, 0, 0, 0, 0, 0, 0, 0)
     End Function
 

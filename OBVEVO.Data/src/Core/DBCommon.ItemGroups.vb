@@ -1,0 +1,101 @@
+Imports OBVEVO.Common.CS.DataMap
+
+''' <summary>
+''' Groups of the bankruptcy estate (ItemGroup rows of the system groups). Each member carries
+''' the fixed id of its row, which is not always its value: GetGuid reads EnumGuid first.
+''' </summary>
+Partial Module DBCommon
+
+    ''' <summary>System groups of the estate of an organisation (and the citizen's groups 22-28 seen from it).</summary>
+    Public Enum SystemItemGroups
+        <CodeAndDescription("ShowAll", "ShowAll"), EnumGuid("{00000001-0000-0000-0000-000000000000}")>
+        ShowAll = 1
+        <CodeAndDescription("Buildings", "Здания"), EnumGuid("{00000002-0000-0000-0000-000000000000}")>
+        Buildings = 2
+        <CodeAndDescription("Constructions", "Сооружения"), EnumGuid("{00000003-0000-0000-0000-000000000000}")>
+        Constructions = 3
+        <CodeAndDescription("Transport", "Транспортные средства"), EnumGuid("{00000004-0000-0000-0000-000000000000}")>
+        Transport = 4
+        <CodeAndDescription("Equipment", "Машины и оборудование"), EnumGuid("{00000005-0000-0000-0000-000000000000}")>
+        Equipment = 5
+        <CodeAndDescription("Others", "Прочие"), EnumGuid("{00000006-0000-0000-0000-000000000000}")>
+        Others = 6
+        <CodeAndDescription("IntangibleAssets", "Нематериальные активы"), EnumGuid("{00000007-0000-0000-0000-000000000000}")>
+        IntangibleAssets = 7
+        <CodeAndDescription("LongInvestments", "Долгосрочные финансовые вложения"), EnumGuid("{00000008-0000-0000-0000-000000000000}")>
+        LongInvestments = 8
+        <CodeAndDescription("Resources", "Запасы"), EnumGuid("{00000009-0000-0000-0000-000000000000}")>
+        Resources = 9
+        <CodeAndDescription("ShortInvestments", "Краткосрочные финансовые вложения"), EnumGuid("{0000000A-0000-0000-0000-000000000000}")>
+        ShortInvestments = 10
+        <CodeAndDescription("NDS", "НДС (Налог на добавленную стоимость)"), EnumGuid("{0000000B-0000-0000-0000-000000000000}")>
+        NDS = 11
+        <CodeAndDescription("CashAssets", "Денежные средства"), EnumGuid("{0000000C-0000-0000-0000-000000000000}")>
+        CashAssets = 12
+        <CodeAndDescription("IncomplConstr", "Незавершенное строительство"), EnumGuid("{0000000D-0000-0000-0000-000000000000}")>
+        IncomplConstr = 13
+        <CodeAndDescription("IncomplProduct", "Незавершенное производство"), EnumGuid("{0000000E-0000-0000-0000-000000000000}")>
+        IncomplProduct = 14
+        <CodeAndDescription("DeptorsDebt", "Дебиторская задолженность"), EnumGuid("{0000000F-0000-0000-0000-000000000000}")>
+        DeptorsDebt = 15
+        <CodeAndDescription("OS", "Основные средства"), EnumGuid("{00000010-0000-0000-0000-000000000000}")>
+        OS = 16
+        <CodeAndDescription("FloatingOthers", "Прочие оборотные активы"), EnumGuid("{00000011-0000-0000-0000-000000000000}")>
+        FloatingOthers = 17
+        <CodeAndDescription("FinishedProduct", "Готовая продукция"), EnumGuid("{00000012-0000-0000-0000-000000000000}")>
+        FinishedProduct = 18
+        <CodeAndDescription("ExtrafloatingOthers", "Прочие внеоборотные активы"), EnumGuid("{00000013-0000-0000-0000-000000000000}")>
+        ExtrafloatingOthers = 19
+        <CodeAndDescription("LandPlot", "Земельный участок"), EnumGuid("{00000014-0000-0000-0000-000000000000}")>
+        LandPlot = 20
+        <CodeAndDescription("InsulatedSpace", "Изолированное помещение"), EnumGuid("{00000015-0000-0000-0000-000000000000}")>
+        InsulatedSpace = 21
+        <CodeAndDescription("RealEstate", "Недвижимое имущество"), EnumGuid("{00000016-0000-0000-0000-000000000000}")>
+        RealEstate = 22
+        <CodeAndDescription("Movable", "Движимое имущество"), EnumGuid("{00000017-0000-0000-0000-000000000000}")>
+        Movable = 23
+        <CodeAndDescription("CashAssets2", "Денежные средства2"), EnumGuid("{00000018-0000-0000-0000-000000000000}")>
+        CashAssets2 = 24
+        <CodeAndDescription("Stock", "Акции и иное учатсие в коммерческих организациях"), EnumGuid("{00000019-0000-0000-0000-000000000000}")>
+        Stock = 25
+        <CodeAndDescription("OtherSecurities", "Иные ценные бумаги"), EnumGuid("{0000001A-0000-0000-0000-000000000000}")>
+        OtherSecurities = 26
+        <CodeAndDescription("ValuableProperty", "Ценное имущество"), EnumGuid("{0000001B-0000-0000-0000-000000000000}")>
+        ValuableProperty = 27
+        <CodeAndDescription("IntellectualPropertyRights", "Исключительные права на результаты интеллектуальной деятельности и приравненные к ним средства индивидуализации"), EnumGuid("{0000001D-0000-0000-0000-000000000000}")>
+        IntellectualPropertyRights = 28
+    End Enum
+
+    ''' <summary>System groups of a citizen's property.</summary>
+    Public Enum SystemPersonalItemGroups
+        <CodeAndDescription("ImmovableProperty", "Недвижимое имущество"), EnumGuid("{00000016-0000-0000-0000-000000000000}")>
+        ImmovableProperty = 1
+        <CodeAndDescription("MovableProperty", "Движимое имущество"), EnumGuid("{00000017-0000-0000-0000-000000000000}")>
+        MovableProperty = 2
+        <CodeAndDescription("Cash", "Денежные средства"), EnumGuid("{00000018-0000-0000-0000-000000000000}")>
+        Cash = 3
+        <CodeAndDescription("Shares", "Акции и иное участие в коммерческих организациях"), EnumGuid("{00000019-0000-0000-0000-000000000000}")>
+        Shares = 4
+        <CodeAndDescription("OtherSecurities", "Иные ценные бумаги"), EnumGuid("{0000001A-0000-0000-0000-000000000000}")>
+        OtherSecurities = 5
+        <CodeAndDescription("ValuableProperty", "Ценное имущество"), EnumGuid("{0000001B-0000-0000-0000-000000000000}")>
+        ValuableProperty = 6
+        <CodeAndDescription("Receivables", "Дебиторская задолженность"), EnumGuid("{0000001C-0000-0000-0000-000000000000}")>
+        Receivables = 7
+        <CodeAndDescription("MeansOfIndividualization", "Исключительные права на результаты интеллектуальной деятельности и приравненные к ним средства индивидуализации"), EnumGuid("{0000001D-0000-0000-0000-000000000000}")>
+        MeansOfIndividualization = 8
+    End Enum
+
+End Module
+
+''' <summary>The fixed id of the reference row an enum member stands for, where it differs from the value.</summary>
+<AttributeUsage(AttributeTargets.Field)>
+Public NotInheritable Class EnumGuidAttribute
+    Inherits Attribute
+
+    Public ReadOnly Property Guid As Guid
+
+    Public Sub New(ByVal value As String)
+        Guid = New Guid(value)
+    End Sub
+End Class
