@@ -287,7 +287,7 @@ Public Class KMObjectsText
         ElseIf textGroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.TechEquipment) OrElse
                 textGroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Standing) OrElse
                 textGroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.OfficeEquipment) OrElse
-                textGroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Other) OrElse
+                textGroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Others) OrElse
                 textGroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Transport_retraining) Then
 
             ' Despite the method name, these groups get the name only.

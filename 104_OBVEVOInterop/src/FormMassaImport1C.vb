@@ -82,13 +82,13 @@ Public Class FormMassaImport1C
             Dim igId As SystemItemGroups
             Select Case myKmForImport
                 Case KmImport.typeKM.OS
-                    igId = SystemItemGroups.CostItems
+                    igId = SystemItemGroups.OS
                 Case KmImport.typeKM.Material
-                    igId = SystemItemGroups.Material
+                    igId = SystemItemGroups.Resources
                 Case KmImport.typeKM.Money
-                    igId = SystemItemGroups.Cash
+                    igId = SystemItemGroups.CashAssets
                 Case KmImport.typeKM.WorkInProcess
-                    igId = SystemItemGroups.Othert
+                    igId = SystemItemGroups.Others
                 Case KmImport.typeKM.NDS
                     igId = SystemItemGroups.NDS
                 ' Receivables and no selection have no target group, so the list is disabled and

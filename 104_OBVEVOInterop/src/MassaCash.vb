@@ -12,7 +12,7 @@ Namespace OBVEVO.Interop
         Public Sub New(transaction As ItemListDS.ItemListRow, ByVal manproc_id As Guid)
             MyBase.new(transaction, manproc_id)
 
-            _transaction.group_id = OBVEVO.Data.DBCommon.GetGuid(DBCommon.SystemItemGroups.group_massa_cash)
+            _transaction.group_id = OBVEVO.Data.DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets)
         End Sub
 
         Public Property Amount As Double Implements Economic.Objects.IMassaCash.Amount

@@ -13,7 +13,7 @@ Namespace OBVEVO.Interop
         Public Sub New(transaction As ItemListDS.ItemListRow, manproc_id As Guid)
             MyBase.new(transaction, manproc_id)
 
-            _transaction.group_id = OBVEVO.Data.DBCommon.GetGuid(DBCommon.SystemItemGroups.group_massa_NDS)
+            _transaction.group_id = OBVEVO.Data.DBCommon.GetGuid(DBCommon.SystemItemGroups.NDS)
         End Sub
         Public Property Amount As Double Implements GALRIRIX.Economic.Objects.IMassaNDS.Amount
             Get

@@ -14,7 +14,7 @@ Namespace OBVEVO.Interop
         Public Sub New(transaction As Data.ItemListDS.ItemListRow, manproc_id As Guid)
             MyBase.new(transaction, manproc_id)
 
-            _transaction.group_id = OBVEVO.Data.DBCommon.GetGuid(DBCommon.SystemItemGroups.group_massa_objects)
+            _transaction.group_id = OBVEVO.Data.DBCommon.GetGuid(DBCommon.SystemItemGroups.Others)
         End Sub
 
         Public Property InventoryNumber As String Implements Economic.Objects.IMassaObject.InventoryNumber

@@ -36,7 +36,7 @@ namespace Exposure
         /// <summary>
         /// Квалификатор "Недвижимое имущество"
         /// </summary>
-        private readonly static Guid RealEstateDomainId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Estate);
+        private readonly static Guid RealEstateDomainId = DBCommon.GetGuid(DBCommon.SystemItemGroups.RealEstate);
 
         /// <summary>
         /// Квалификатор недвижимого имущества (условно-ликвидное)
@@ -61,7 +61,7 @@ namespace Exposure
         /// <summary>
         /// Квалификатор "Дебиторские задолженности"
         /// </summary>
-        private readonly static Guid DebtorDebtDomainId = DBCommon.GetGuid(DBCommon.SystemItemGroups.DebitorDebts);
+        private readonly static Guid DebtorDebtDomainId = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt);
 
         /// <summary>
         /// Квалификатор дебиторской задолженности
@@ -91,7 +91,7 @@ namespace Exposure
         /// <summary>
         /// Квалификатор "Иное имущество"
         /// </summary>
-        private readonly static Guid OtherPropertyDomainId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Other);
+        private readonly static Guid OtherPropertyDomainId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Others);
 
         /// <summary>
         /// Квалификатор "Условная дебиторская задолженность"

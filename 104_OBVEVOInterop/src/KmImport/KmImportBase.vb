@@ -172,7 +172,7 @@ Namespace OBVEVO.Interop.KmImport
             m_ItemNumber = LastItemNumber
             ' Duplicate checks for money see only items in the debtor accounts group, not the
             ' whole estate.
-            m_ExistItemKm = ItemListBO.GetByGroup(ManProcID, DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorAccounts))
+            m_ExistItemKm = ItemListBO.GetByGroup(ManProcID, DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets))
             m_NewItemKm = New ItemListDS
 
             ' The procedure must exist, because its first row supplies the debtor whose accounts
@@ -218,7 +218,7 @@ Namespace OBVEVO.Interop.KmImport
                 Dim NewItem As ItemListDS.ItemListRow = ItemListBO.NewItemListRow(m_NewItemKm)
                 NewItem.item_number = m_ItemNumber
                 NewItem.manproc_id = _ManProcID
-                NewItem.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorAccounts)
+                NewItem.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets)
                 NewItem.name = item.Name
                 NewItem.item_sum = item.PriceBalance
                 NewItem.comment = item.Comment

@@ -20,8 +20,8 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Resolved once per process and shared by all instances.
         ''' </summary>
-        Private Shared ReadOnly cashGroupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.PPSYS_ITEM_GROUP_DS)
-        Private Shared ReadOnly vatGroupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.PPSYS_ITEM_GROUP_NDS)
+        Private Shared ReadOnly cashGroupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets)
+        Private Shared ReadOnly vatGroupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.NDS)
 
 
         Public Sub New()
@@ -279,7 +279,7 @@ Namespace ManagerProcedureForms
             message.AppendLine()
             message.AppendLine()
 
-            Dim debitorsDebtsGroupID As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.PPSYS_ITEM_GROUP_DEBITORS_DEBT)
+            Dim debitorsDebtsGroupID As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt)
 
             Dim index As Integer = 0
 
@@ -464,7 +464,7 @@ Namespace ManagerProcedureForms
 
             'Дебиторские задолженности заёмников
             Dim debitorsDebtsGroupId As Guid
-            debitorsDebtsGroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.PPSYS_ITEM_GROUP_DEBITORS_DEBT)
+            debitorsDebtsGroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt)
 
             Return selectedItems.Where(
                 Function(i) i.group_id = debitorsDebtsGroupId)
@@ -508,7 +508,7 @@ Namespace ManagerProcedureForms
 
         Private Function GetOtherItems(selectedItems As IEnumerable(Of ItemListDS.ItemListRow)) As IEnumerable(Of ItemListDS.ItemListRow)
             If (selectedItems IsNot Nothing) Then
-                Dim groupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.PPSYS_ITEM_GROUP_DEBITORS_DEBT)
+                Dim groupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt)
 
                 Return selectedItems.Where(
                     Function(i) i.group_id <> groupId)

@@ -589,7 +589,7 @@ Public Class FinancialReportGenerator
                 itemsModel.Exclude = itemRow.Isitem_excludeNull OrElse itemRow.item_exclude
                 itemsModel.PricePermanent = If(itemRow.Isprice_permanentNull, 0, itemRow.price_permanent)
                 '' В одной таблице цена оценки хранится в разных колнках.
-                If itemRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.Securities) OrElse itemRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.Currency) Then
+                If itemRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.ShortInvestments) OrElse itemRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets) Then
                     itemsModel.PriceEstimation = If(itemRow.Isitem_sumNull, 0, itemRow.item_sum)
                 Else
                     itemsModel.PriceEstimation = If(itemRow.Isprice_estimationNull, 0, itemRow.price_estimation)

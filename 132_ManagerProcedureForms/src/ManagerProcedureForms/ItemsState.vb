@@ -104,7 +104,7 @@ Namespace ManagerProcedureForms
         Private Sub AppendItog(ByVal htmlText As StringBuilder, ByVal itemList As ItemListDS, ByVal totals As AssetsTotals, Optional ByVal cssClass As String = "left6")
             Dim expr As String = ""
             Dim rows As DataRow() = Nothing
-            If totals.grpId = DBCommon.GetGuid(DBCommon.SystemItemGroups.SystemItemGroupsDeptors) Then 'Список дебиторок для должников
+            If totals.grpId = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt) Then 'Список дебиторок для должников
                 rows = DeptorDebtsBO.GetDeptors(ItemGroupId, False).Tables(0).Select()
             Else
                 Select Case totals.CurrentAssetsTag

@@ -14,7 +14,7 @@ Public Class AssetGroupDialog
         Dim strAdd As String = " AND NOT group_id IN (@ShowAll,@DeptorDept,@CashAssets,@NDS)"
         Dim aParams As New ArrayList
         aParams.Add(DbParamFactory.Create("@ShowAll", DBCommon.GetGuid(DBCommon.SystemItemGroups.ShowAll)))
-        aParams.Add(DbParamFactory.Create("@DeptorDept", DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorDept)))
+        aParams.Add(DbParamFactory.Create("@DeptorDept", DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt)))
         aParams.Add(DbParamFactory.Create("@CashAssets", DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets)))
         aParams.Add(DbParamFactory.Create("@NDS", DBCommon.GetGuid(DBCommon.SystemItemGroups.NDS)))
 

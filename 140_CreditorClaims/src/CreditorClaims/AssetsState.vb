@@ -93,7 +93,7 @@ Public Class AssetsState
 
         ' The debtors system group takes its rows from the debtor debts, not from the item list
         ' passed in.
-        If rw.grpId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Deptors) Then
+        If rw.grpId = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt) Then
             DRS = DeptorDebtsBO.GetDeptors(ProjectGroupId, False).Tables(0).Select()
         Else
             Select Case rw.CurrentAssetsTag

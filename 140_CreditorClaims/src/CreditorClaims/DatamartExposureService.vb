@@ -15,7 +15,7 @@ Namespace CreditorClaims
 	''' </summary>
 	Public Class DatamartExposureService
 
-		Private Shared ReadOnly GroupCashId As Guid = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.Cash)
+		Private Shared ReadOnly GroupCashId As Guid = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.CashAssets)
 
 		Private Shared ReadOnly GroupNDSId As Guid = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.NDS)
 
@@ -257,7 +257,7 @@ Namespace CreditorClaims
 			messageResult.AppendLine()
 			messageResult.AppendLine()
 			' Quantity and unit are left out for items of the address system group.
-			Dim exceptGroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.address)
+			Dim exceptGroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets)
 			Dim indexItem As Integer = 0
 			Dim itemCount As Integer = itemForBidding.Count()
 			For Each item In itemForBidding
@@ -418,7 +418,7 @@ Namespace CreditorClaims
 				Return New List(Of OBVEVO.Data.ItemListDS.ItemListRow)()
 			End If
 
-			Dim cashGroupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.address)
+			Dim cashGroupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets)
 			Return itemForBidding.Where(Function(row) row.group_id <> cashGroupId)
 		End Function
 
@@ -462,7 +462,7 @@ Namespace CreditorClaims
 				Return New List(Of OBVEVO.Data.ItemListDS.ItemListRow)()
 			End If
 
-			Dim cashGroupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.address)
+			Dim cashGroupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets)
 			Return itemForBidding.Where(Function(row) row.group_id = cashGroupId)
 		End Function
 

@@ -185,7 +185,7 @@ Namespace CreditorClaims
         Private ReadOnly Property IsDeptorDept() As Boolean
             Get
                 Dim row As ItemListDS.ItemListRow = CType(AMAState.CurrentRow, ItemListDS.ItemListRow)
-                Return (row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.ДебиторскаяЗадолженность))
+                Return (row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.DeptorsDebt))
             End Get
         End Property
 
@@ -290,8 +290,8 @@ Namespace CreditorClaims
             Dim isNotDeptorDept As Boolean = False
             For Each row As ItemListDS.ItemListRow In AMAState.SelectedRows
                 If row.item_id <> System.Guid.Empty Then
-                    isDeptorDept = isDeptorDept OrElse (row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.ДебиторскаяЗадолженность))
-                    isNotDeptorDept = isNotDeptorDept OrElse (row.group_id <> DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.ДебиторскаяЗадолженность))
+                    isDeptorDept = isDeptorDept OrElse (row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.DeptorsDebt))
+                    isNotDeptorDept = isNotDeptorDept OrElse (row.group_id <> DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.DeptorsDebt))
                 End If
             Next
 
@@ -312,7 +312,7 @@ Namespace CreditorClaims
                     ' on the presenter's dataset. All changes are saved in one Update.
                     Dim ds = BO.ItemListBO.GetList(AMAState.ManProcId)
                     For Each row As ItemListDS.ItemListRow In AMAState.SelectedRows
-                        If row.item_id <> System.Guid.Empty And Not (row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.ДебиторскаяЗадолженность)) Then
+                        If row.item_id <> System.Guid.Empty And Not (row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.DeptorsDebt)) Then
                             Global.OBVEVO.Data.BO.ItemListBO.ChangeGroup(ds, row.item_id, group_id, assestTag)
                         End If
                     Next
@@ -430,7 +430,7 @@ Namespace CreditorClaims
         Protected Sub EditCurrentItem(ByVal create As Boolean)
             Dim row As ItemListDS.ItemListRow = CType(AMAState.CurrentRow, ItemListDS.ItemListRow)
 
-            If row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.ДебиторскаяЗадолженность) Then
+            If row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.DeptorsDebt) Then
                 If create Then
                     ShowDebtorDebtRegister(CType(AMAState.MainForm, Form), AMAState.ManProcId)
                 Else
@@ -515,7 +515,7 @@ Namespace CreditorClaims
                     End If
                 End If
                 Dim accountData As OBVEVO.Data.AccountDS
-                If row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.ДебиторскаяЗадолженность) Then
+                If row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.DeptorsDebt) Then
                     accountData = BO.AccountTransactionBO.GetRecordForDebtoDebtId(row.item_id)
                 Else
                     accountData = BO.AccountTransactionBO.GetRecordForItemId(row.item_id)
@@ -681,7 +681,7 @@ Namespace CreditorClaims
         ''' kinds of row also lose their Photo attachment folder.
         ''' </summary>
         Protected Function DeleteRow(ByVal row As ItemListDS.ItemListRow) As Boolean
-            If row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.ДебиторскаяЗадолженность) Then
+            If row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.DeptorsDebt) Then
                 Dim dsRow As DeptorsDebtDS.DeptorsDebtRow = BO.DeptorDebtsBO.GetByID(row.item_id).DeptorsDebt(0)
                 Global.OBVEVO.Data.BO.DeptorDebtsBO.Delete(row.item_id)
                 Global.GARTARO.Data.CS.ActionLog.Controllers.ActionLogController.TrySaveDebtorDebtInfoInDB(AMAState.ManProcId, WorkspaceState.CurrentUser.Id, OBVEVO.Domain.Logs.ActionType.Удаление,
@@ -772,7 +772,7 @@ Namespace CreditorClaims
             Dim result As Boolean
             If Not create AndAlso itemId = Guid.Empty Then
                 result = False
-            ElseIf groupId = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.ДебиторскаяЗадолженность) Then
+            ElseIf groupId = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.DeptorsDebt) Then
                 result = ShowDebtorDebtRegister(owner, manProcId)
             Else
                 Dim editForm As New ItemEditForm(itemId, groupId, manProcId, Nothing, False, False)
@@ -897,7 +897,7 @@ Namespace CreditorClaims
 
         Public Function ShowItemEditor(ByVal row As ItemListDS.ItemListRow, Optional ByVal owner As IWin32Window = Nothing) As DialogResult
             Dim result As DialogResult
-            If row IsNot Nothing AndAlso row.group_id <> DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.ДебиторскаяЗадолженность) Then
+            If row IsNot Nothing AndAlso row.group_id <> DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.DeptorsDebt) Then
                 Dim editForm As New ItemEditForm(row.item_id, row.group_id, row.manproc_id, Nothing, False, True)
                 Dim answer As DialogResult = editForm.ShowDialog(owner)
                 If answer = DialogResult.OK Then

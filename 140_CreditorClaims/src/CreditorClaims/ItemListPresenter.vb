@@ -125,7 +125,7 @@ Public Class ItemListPresenter
         If dsRow.Isitem_sumNull = False Then
             ' For inventories and land, item_sum overwrites all three valuation prices. This
             ' happens before the zero checks below, so a zero item_sum ends up null.
-            If dsRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.inventories) OrElse dsRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.land) Then
+            If dsRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.Resources) OrElse dsRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.LandPlot) Then
                 dsRow.price_estimation = dsRow.item_sum
                 dsRow.price_balance = dsRow.item_sum
                 dsRow.price_permanent = dsRow.item_sum
@@ -152,7 +152,7 @@ Public Class ItemListPresenter
 
         If dsRow.Isprice_permanentNull = False AndAlso dsRow.price_permanent = 0 Then
             ' In the "other" group, a zero permanent price is kept as an actual 0.
-            If dsRow.group_id.Equals(DBCommon.GetGuid(DBCommon.SystemItemGroups.other)) = False Then
+            If dsRow.group_id.Equals(DBCommon.GetGuid(DBCommon.SystemItemGroups.Others)) = False Then
                 dsRow.Setprice_permanentNull()
             End If
         End If

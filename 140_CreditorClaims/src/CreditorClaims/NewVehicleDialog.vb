@@ -100,7 +100,7 @@ Public Class NewVehicleDialog
 #Region "Save data"
 
     Private Sub SaveItem()
-        Dim groupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.ТранспортныеСредства)
+        Dim groupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.Transport)
         Dim ds As ItemListDS = New ItemListDS
         Dim dr As ItemListDS.ItemListRow = BO.ItemListBO.NewItemListRow(ds)
 

@@ -167,11 +167,11 @@ Public Class RealEstateForm
         Dim slct As Integer = comboNameObject.SelectedIndex
         Select Case slct
             Case 0
-                secondary_group = DBCommon.GetGuid(DBCommon.SystemItemGroups.RealEstateBuildingLand)
+                secondary_group = DBCommon.GetGuid(DBCommon.SystemItemGroups.LandPlot)
             Case 1
-                secondary_group = DBCommon.GetGuid(DBCommon.SystemItemGroups.RealEstateBuilding)
+                secondary_group = DBCommon.GetGuid(DBCommon.SystemItemGroups.Buildings)
             Case 2
-                secondary_group = DBCommon.GetGuid(DBCommon.SystemItemGroups.RealEstateStructure)
+                secondary_group = DBCommon.GetGuid(DBCommon.SystemItemGroups.Constructions)
             Case 3
                 secondary_group = DBCommon.GetGuid(DBCommon.SystemItemGroups.RealEstateNU)
         End Select

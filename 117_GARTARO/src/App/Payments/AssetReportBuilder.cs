@@ -441,7 +441,7 @@ namespace App.Payments
                 // The group kind is cast straight to AssetsType, so the stored kind values must
                 // match that enum.
                 var oAssetsTotals = new AssetsTotals(group.group_id, group.name, (AssetsType)group.kind, AssetsTag.NONE);
-                if (oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.DEBITOR_DEBT))
+                if (oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt))
                 {
                     // Debtor debt totals come from the debts marked as included, not from the item
                     // list used by every other group.
@@ -475,7 +475,7 @@ namespace App.Payments
                 // calculation still sees the unit values computed above. Moving the zeroing
                 // earlier would change what CalculateSubGroupKm receives.
                 if (oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.MOVEMENT_EXPENSES) ||
-                    oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.DEBITOR_DEBT))
+                    oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt))
                 {
                     // A worked example: a debtor debt group computed with 3 included units ends
                     // with UnitInc 0 and UnitExc 0. Its money totals are left unchanged.
@@ -486,7 +486,7 @@ namespace App.Payments
                 // When Settings.Instance.AVAT is off, the EXTRAFLOATING group is still calculated
                 // but never added to the result. ExtrafloatingAssets then receives a list without
                 // that group.
-                if (!Settings.Instance.AVAT && oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.EXTRAFLOATING))
+                if (!Settings.Instance.AVAT && oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.NDS))
                 {
                     // Skipping at this point means the dropped group's subgroup work was already
                     // done and is thrown away.

@@ -534,7 +534,7 @@ namespace GARTARO.Data.CS.EFRSB
                 // Cash and deposited funds report their item sum and no assessed value; every
                 // other group reports book and assessed prices.
                 if (balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Deposited) ||
-                            balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Cash))
+                            balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets))
                 {
                     balance.BalanceSum = item.item_sum;
                 }
@@ -608,7 +608,7 @@ namespace GARTARO.Data.CS.EFRSB
             {
                 ItemListInfo deptorInfo = new ItemListInfo();
                 deptorInfo.Name = debt.DebitorName;
-                deptorInfo.ItemTypeId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Debitor);
+                deptorInfo.ItemTypeId = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt);
                 deptorInfo.BalanceSum = debt.IsSummNull() ? 0 : debt.Summ;
                 deptorInfo.AssessedSum = debt.IsDebtValueNull() ? 0 : debt.DebtValue;
                 deptorInfo.IsNotIncluded = debt.not_included;
@@ -644,7 +644,7 @@ namespace GARTARO.Data.CS.EFRSB
                 PhysicalItemListInfo deptorInfo = new PhysicalItemListInfo
                 {
                     Name = string.Format("Дебиторская задолженность {0}", row.DebitorName),
-                    ItemTypeId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Debitor),
+                    ItemTypeId = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt),
                     AssessedSum = row.IsDebtValueNull() ? 0 : row.DebtValue,
                     ResidualSum = row.Summ,
                     IsNotIncluded = row.not_included,
@@ -762,7 +762,7 @@ namespace GARTARO.Data.CS.EFRSB
             }
             else
             {
-                if (item.group_id == GetGuid(SystemItemGroups.Cash))
+                if (item.group_id == GetGuid(SystemItemGroups.CashAssets))
                 {
                     // type6 0 is the cash desk, 1 is current accounts, and anything else is other
                     // funds.
@@ -844,7 +844,7 @@ namespace GARTARO.Data.CS.EFRSB
             }
             else
             {
-                if (balance.ItemTypeId == GetGuid(SystemItemGroups.Cash))
+                if (balance.ItemTypeId == GetGuid(SystemItemGroups.CashAssets))
                 {
                     // Cash counts toward the residual only in roubles, compared case-insensitively
                     // after ToLower.
@@ -1121,7 +1121,7 @@ namespace GARTARO.Data.CS.EFRSB
                         info.Append($"год выпуска: {item.made_year}");
                     }
                 }
-                else if(item.group_id == GetGuid(SystemItemGroups.Cash))
+                else if(item.group_id == GetGuid(SystemItemGroups.CashAssets))
                 {
                     info.Append(item.name);
                     // Cash notes always start with the item name; non-rouble cash also gets its

@@ -611,13 +611,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
       var systemGroup = DBCommon.GetItemGroup(group_id);
       switch (systemGroup)
       {
-        case DBCommon.SystemItemGroups.Lands: // Земельные участки
-        case DBCommon.SystemItemGroups.Estate: // Здания и помещения
+        case DBCommon.SystemItemGroups.LandPlot: // Земельные участки
+        case DBCommon.SystemItemGroups.Buildings: // Здания и помещения
         case DBCommon.SystemItemGroups.Constructions:
-        case DBCommon.SystemItemGroups.UnfinishedConstruction:
+        case DBCommon.SystemItemGroups.IncomplConstr:
         case DBCommon.SystemItemGroups.PropertyComplex:
             category = "Недвижимое имущество"; break;
-        case DBCommon.SystemItemGroups.MovableItems:
+        case DBCommon.SystemItemGroups.Movable:
         // Securities from the item list are filed as movables, not under the securities category.
         case DBCommon.SystemItemGroups.Security:
             category = "Движимое имущество"; break;
