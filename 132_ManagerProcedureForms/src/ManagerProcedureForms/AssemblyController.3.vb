@@ -74,9 +74,9 @@ Partial Public Class AssemblyController
         If AssemblyType = OBVEVO.Data.BO.AssemblyType.NotifyCommetteeAssembly Then
             'собыраем док - Уведомление или заседание кропами
             If (DBCommon.ProcedureForPhysical(procedureOrigId)) Then
-                docGuid = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.NotifyCommetteeAssemblyForPerson)
+                docGuid = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.PhysicalPerson)
             Else
-                docGuid = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.NotifyCommetteeAssemblyForCompany)
+                docGuid = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.UnPhysicalPerson)
             End If
         ElseIf AssemblyType = OBVEVO.Data.BO.AssemblyType.NotifyWorkerAssembly Then
                 ' A procedure type with no matching Case leaves docGuid as Guid.Empty, so the
@@ -87,9 +87,9 @@ Partial Public Class AssemblyController
                          DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
 
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.ReconstructionAndRestructing)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeSupervision)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.ReconstructionAndRestructing)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblySupervision)
                         End If
 
 
@@ -97,9 +97,9 @@ Partial Public Class AssemblyController
                      DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
 
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.Bankruptcy)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeBankruptcy)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.Bankruptcy)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyBanktucy)
                         End If
 
 
@@ -107,32 +107,32 @@ Partial Public Class AssemblyController
                      DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
 
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.FinancialRecovery)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeRealization)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.FinancialRecovery)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyRealization)
                         End If
 
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement),
                      DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.ExternalManagement)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeExternal)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.ExternalManagement)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyExternal)
                         End If
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.AmicableAgreement)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeWorldRules)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.AmicableAgreement)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyWorldRules)
                         End If
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.RestructuringIndividuals)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeReorganization)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.RestructuringIndividuals)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyReorganization)
                         End If
 
                 End Select
@@ -153,28 +153,28 @@ Partial Public Class AssemblyController
                 Select Case procedureOrigId
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation),
                          DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.ReconstructionAndRestructing)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblySupervision)
 
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings),
                          DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.Bankruptcy)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyBankrupct)
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor),
                          DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.FinancialRecovery)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyRealization)
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement),
                          DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.ExternalManagement)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyExternal)
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.AmicableAgreement)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyGlobalRule)
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.RestructuringIndividuals)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyReorganization)
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.RestructuringIndividuals)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyReorganization)
                 End Select
 
                 ' Statistics are sent only for in-person meetings of the default meeting type.

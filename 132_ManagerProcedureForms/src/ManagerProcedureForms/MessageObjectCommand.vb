@@ -387,21 +387,21 @@ Namespace ManagerProcedureForms
             Select Case parentProcId
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtor),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtorNew)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.LaterMeeting)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.SroCreditors)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Observation),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NewMeetingLaterReport)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyNabludCreditor)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagement),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagementNew)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NewMeetingWithReplacement)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyRestructCreditor)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.PostponementOfTheMeeting)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyBankrotCreditor)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.OBFIAVSM)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyVneshCreditor)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotificationOfTheCourtsDecisionToCancel)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyUippCreditor)
             End Select
             ' Any exception in this block, including one raised while the form is shown, is
             ' reported as a missing document template.

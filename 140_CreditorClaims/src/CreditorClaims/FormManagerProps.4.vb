@@ -246,7 +246,7 @@ Namespace CreditorClaims
 				If TypeOf AMABaseController.Instance Is AnalyticsController Then CType(AMABaseController.Instance, AnalyticsController).DoCommand("Refresh")
 
 				' #6163
-				Dim prevSelectedHeaderId As Guid = DBCommon.GetGuid(DBCommon.HeaderDocumentId.Стандартная)
+				Dim prevSelectedHeaderId As Guid = DBCommon.GetGuid(DBCommon.HeaderDocumentId.Bankruptcy)
 				' The statistic is sent only when the standard header is newly selected. Missing
 				' or empty HeaderData counts as Guid.Empty, which is different from the standard
 				' id.

@@ -46,30 +46,30 @@ Namespace Assembly.Views
 
         Public Shared Function GetHeaderDocumentId(headerId As Guid) As DBCommon.HeaderDocumentId
             ' Guid.Empty and any id not listed below map to UnasignedManagerReports.
-            If headerId = Guid.Empty Then Return DBCommon.HeaderDocumentId.UnasignedManagerReports
+            If headerId = Guid.Empty Then Return DBCommon.HeaderDocumentId.Unknown
             Select Case headerId
-                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.PatrimonyAudit)
-                    Return DBCommon.HeaderDocumentId.PatrimonyAudit
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.Bankruptcy)
+                    Return DBCommon.HeaderDocumentId.Bankruptcy
 
-                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.ReportManagerActivity)
-                    Return DBCommon.HeaderDocumentId.ReportManagerActivity
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.Creditor)
+                    Return DBCommon.HeaderDocumentId.Creditor
 
-                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.InventoryOfProperty)
-                    Return DBCommon.HeaderDocumentId.InventoryOfProperty
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.Debtor)
+                    Return DBCommon.HeaderDocumentId.Debtor
 
-                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.ConversionPeriodReport)
-                    Return DBCommon.HeaderDocumentId.ConversionPeriodReport
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.Persons)
+                    Return DBCommon.HeaderDocumentId.Persons
 
 
-                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.LiquidationPeriodIncomingBalanceMonetary)
-                    Return DBCommon.HeaderDocumentId.LiquidationPeriodIncomingBalanceMonetary
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.Commissions)
+                    Return DBCommon.HeaderDocumentId.Commissions
 
-                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.ArbitrationCourtOrder)
-                    Return DBCommon.HeaderDocumentId.ArbitrationCourtOrder
+                Case DBCommon.GetGuid(DBCommon.HeaderDocumentId.Cases)
+                    Return DBCommon.HeaderDocumentId.Cases
 
 
                 Case Else
-                    Return DBCommon.HeaderDocumentId.UnasignedManagerReports
+                    Return DBCommon.HeaderDocumentId.Unknown
             End Select
 
         End Function
@@ -86,7 +86,7 @@ Namespace Assembly.Views
 
         Public Shared Function IsSpecialHeaderDocument(headerId As Guid) As Boolean
             ' True when the header's first document is the arbitration court order.
-            Return (GetFirstDocumentId(headerId) = DBCommon.GetGuid(DBCommon.HeaderDocumentId.ArbitrationCourtOrder))
+            Return (GetFirstDocumentId(headerId) = DBCommon.GetGuid(DBCommon.HeaderDocumentId.Cases))
         End Function
 
         ''' <summary>
