@@ -277,13 +277,13 @@ Public Class ManagerFee
 
     Private Function k_sec(ByVal SecurityLevel As DBCommon.SecurityLevels) As Double
         Select Case SecurityLevel
-            Case DBCommon.SecurityLevels.Красный
+            Case DBCommon.SecurityLevels.Red
                 Return 1.25
-            Case DBCommon.SecurityLevels.Оранжевый
+            Case DBCommon.SecurityLevels.Orange
                 Return 1.1
-            Case DBCommon.SecurityLevels.Зелёный
+            Case DBCommon.SecurityLevels.Green
                 Return 1.2
-            Case DBCommon.SecurityLevels.Серый
+            Case DBCommon.SecurityLevels.Grey
                 Return 1
             ' Any other level returns 0, which makes Fee 0.
             Case Else

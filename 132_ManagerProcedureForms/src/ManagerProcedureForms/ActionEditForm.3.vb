@@ -1099,12 +1099,12 @@ Partial Public Class ActionEditForm
             End If
 
             formulaDebtorBalancePriceParam = PropsBO.FindPropsRow(_generationContext.paramCache.Props, "deptorsecuritylevel")
-            Dim debtorSecurityLevel As DBCommon.SecurityLevels = DBCommon.SecurityLevels.notSet
+            Dim debtorSecurityLevel As DBCommon.SecurityLevels = DBCommon.SecurityLevels.NotSet
             If Not formulaDebtorBalancePriceParam Is Nothing Then
                 Try
                     debtorSecurityLevel = DBCommon.SecurityLevelByName(formulaDebtorBalancePriceParam.value)
                 Catch ex As Exception
-                    debtorSecurityLevel = DBCommon.SecurityLevels.notSet
+                    debtorSecurityLevel = DBCommon.SecurityLevels.NotSet
                 End Try
             End If
 

@@ -189,7 +189,7 @@ Partial Public Class ActionEditForm
                         ' Определение Видимости списка параметров
                         Dim bParamVisible As Boolean
                         bParamVisible = (_generationContext.paramCache.Props.Count > 0) AndAlso
-                            ((State.State.CurrentItem IsNot Nothing) OrElse (Not (State.StateT.CurrentItemT.Kind = OBVEVO.Data.DBCommon.DocumentType.doc_report)))
+                            ((State.State.CurrentItem IsNot Nothing) OrElse (Not (State.StateT.CurrentItemT.Kind = OBVEVO.Data.DBCommon.DocumentType.Report)))
 
                         ctlParamGrid.Visible = bParamVisible
                         cbCopyFile.Visible = bParamVisible

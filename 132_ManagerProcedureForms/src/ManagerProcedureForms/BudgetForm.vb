@@ -299,9 +299,9 @@ Partial Public Class BudgetForm
 
             Case BudgetItemExpense.Income
                 e.Group.Title = CodeAndDescriptionAttribute.GetDescription(BudgetItemExpense.Income)
-            Case BudgetItemExpense.Consumption
-                e.Group.Title = CodeAndDescriptionAttribute.GetDescription(BudgetItemExpense.Consumption)
-            Case BudgetItemExpense.TreasuryExpense
+            Case BudgetItemExpense.Outcome
+                e.Group.Title = CodeAndDescriptionAttribute.GetDescription(BudgetItemExpense.Outcome)
+            Case BudgetItemExpense.Deficit
                 e.Group.Title = String.Empty
         End Select
 
@@ -539,7 +539,7 @@ Partial Public Class BudgetForm
 
                     Me.AppendParentGrid(aExpense, "I", e.Grid)
 
-                Case BudgetItemExpense.Consumption
+                Case BudgetItemExpense.Outcome
 
                     Me.AppendParentGrid(aExpense, "E", e.Grid)
 
@@ -583,11 +583,11 @@ Partial Public Class BudgetForm
                     totalExpense = Me.m_Controller.BudgetPlan(settingsRow.category_name, BudgetItemExpense.Income, settingsRow.category_id)
                     totalExpense = CInt(IIf(totalExpense < 0, -1, 1)) * totalExpense
 
-                Case BudgetItemExpense.Consumption
+                Case BudgetItemExpense.Outcome
                     ' An expense category's plan is the sum of both BudgetPlan results.
-                    totalExpense = Me.m_Controller.BudgetPlan(settingsRow.category_name, BudgetItemExpense.Consumption, settingsRow.category_id) + Me.m_Controller.BudgetPlan(settingsRow.category_name)
+                    totalExpense = Me.m_Controller.BudgetPlan(settingsRow.category_name, BudgetItemExpense.Outcome, settingsRow.category_id) + Me.m_Controller.BudgetPlan(settingsRow.category_name)
                     totalExpense = CInt(IIf(totalExpense < 0, -1, 1)) * totalExpense
-                    realExpense = Me.m_Controller.BudgetFact(BudgetItemExpense.Consumption, settingsRow.category_id)
+                    realExpense = Me.m_Controller.BudgetFact(BudgetItemExpense.Outcome, settingsRow.category_id)
                     realExpense = CInt(IIf(realExpense < 0, -1, 1)) * realExpense
 
             End Select

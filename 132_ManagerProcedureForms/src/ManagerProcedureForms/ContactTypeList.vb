@@ -31,7 +31,7 @@ Public Class ContactTypeList
                 Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Предприятие.ToString
                 Analytics.SearchInAnalytics = True
             Case DBCommon.ContactType.Bank
-                Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Банк.ToString
+                Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Банки.ToString
                 Analytics.SearchInAnalytics = True
 
             Case DBCommon.ContactType.Commissioner

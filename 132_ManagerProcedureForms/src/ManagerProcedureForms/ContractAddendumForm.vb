@@ -401,7 +401,7 @@ Public Class ContractAddendumForm
         If ValidationContext.DateIsValid(mtbDateStart, False) Then
             startDate = Util.ParseDate(mtbDateStart.Text, Util.DateFormat.DD_MM_YYYY_dots)
         Else
-            If Not cmbRegularity.SelectedItem.Equals(DBCommon.ContractRegularity.EveryMonth) Then
+            If Not cmbRegularity.SelectedItem.Equals(DBCommon.ContractRegularity.Monthly) Then
                 Alert.Info(Me, "Необходимо заполнить дату начала действия договора")
                 DialogResult = Windows.Forms.DialogResult.None
                 Cursor = Cursors.Default
@@ -723,7 +723,7 @@ Public Class ContractAddendumForm
         ' This assumes DBCommon.PaymentType values follow the list order, since the selected index
         ' is parsed as the enum.
         If Not cmbPaymentType Is Nothing AndAlso System.Enum.TryParse(CStr(cmbPaymentType.SelectedIndex), _paymentType) Then
-            Dim toVisible As Boolean = (Not _paymentType = DBCommon.PaymentType.PerformedWorks)
+            Dim toVisible As Boolean = (Not _paymentType = DBCommon.PaymentType.FromCompletedWork)
             lblAmount.Visible = toVisible
             txtSalary.Visible = toVisible
             lblAmountRub.Visible = toVisible

@@ -211,7 +211,7 @@ Namespace ManagerProcedureForms
       Me.IsCreateNewObject = True
       ' Analytics lookups from this list are limited to the Banki category. ContactList2 enables
       ' analytics search without setting a category.
-      Analytics.CategorySearch = OBVEVO.Data.DBCommon.AnalyticsSearchCategories.Banki.ToString
+      Analytics.CategorySearch = OBVEVO.Data.DBCommon.AnalyticsSearchCategories.Банки.ToString
       Analytics.SearchInAnalytics = True
       Me.Columns = {
         New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, ,

@@ -46,7 +46,7 @@ Namespace ManagerProcedureForms
 
             ' Guid.Empty marks the grand total as a node made here and not taken from a stored
             ' group.
-            Dim totTotal As New AssetsTotals(Guid.Empty, "Всего имущества", DBCommon.AssetsType.Property, DBCommon.AssetsTag.All)
+            Dim totTotal As New AssetsTotals(Guid.Empty, "Всего имущества", DBCommon.AssetsType.Estate, DBCommon.AssetsTag.All)
             totTotal.AddSubGroup(totExtrafloating)
             totTotal.AddSubGroup(totFloating)
 

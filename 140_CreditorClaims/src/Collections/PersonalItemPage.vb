@@ -434,7 +434,7 @@ Public Class PersonalItemPage
                 transactionForPP.TransactionType = transactionRow.transaction_type
                 ' Transfer-deposit records never count as main-account records. Income counts as
                 ' main only when its account exists and is in the main or deposit group.
-                If transactionRow.transaction_type = DBCommon.TransactionType.TransferDeposit Then
+                If transactionRow.transaction_type = DBCommon.AccountingTypeEnum.Transfer Then
                     transactionForPP.TransactionTypetext = "Перенос задатка"
                     transactionForPP.IsAccountMain = False
                 Else

@@ -383,12 +383,12 @@ Partial Public Class ActionDocumentForm
                             If Not row.Ismail_typeNull() Then
                                 mailTypeValue = CInt(row.mail_type)
                                 ' A stored 0 is treated as an ordinary mail-out.
-                                If mailTypeValue = 0 Then mailTypeValue = MailType.Mailout
+                                If mailTypeValue = 0 Then mailTypeValue = MailType.DocumentMail
                             End If
                         End If
 
                         Select Case mailTypeValue
-                            Case MailType.MailOrder
+                            Case MailType.OrderMail
 
                                 Dim doc As MailOrderDS = BO.MailOrderBO.GetById(info_mail_out.MailOutId)
                                 Dim row As MailOrderDS.MailOrderRow = doc.MailOrder.FindBymail_id(info_mail_out.MailOutId)
@@ -396,7 +396,7 @@ Partial Public Class ActionDocumentForm
                                 DBCommon.SetDbValue(row, "original_document_id", Util.FormatGuid(documentArchiveId.Value), DBCommon.DBTypeEnum.Guid)
                                 BO.MailOrderBO.Update(doc)
 
-                            Case MailType.Mailout
+                            Case MailType.DocumentMail
 
                                 Dim doc As MailOutDS = BO.MailOutBO.GetById(info_mail_out.MailOutId)
                                 Dim row As MailOutDS.MailOutRow = doc.MailOut.FindBymail_id(info_mail_out.MailOutId)

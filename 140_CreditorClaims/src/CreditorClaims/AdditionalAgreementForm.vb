@@ -808,7 +808,7 @@ Public Class AdditionalAgreementForm
         Dim contractPayType As DBCommon.PaymentType
         If cmbPaymentType Is Nothing Then Return
         If [Enum].TryParse(cmbPaymentType.SelectedIndex, contractPayType) Then
-            Dim isVisible = (contractPayType <> DBCommon.PaymentType.InAccordanceWithExecutedWork_ByAct)
+            Dim isVisible = (contractPayType <> DBCommon.PaymentType.FromCompletedWork)
             lblAmount.Visible = isVisible
             txtSalary.Visible = isVisible
             lblAmountRub.Visible = isVisible

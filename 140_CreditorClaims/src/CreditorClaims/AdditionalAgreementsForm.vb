@@ -103,7 +103,7 @@ Public Class AdditionalAgreementsForm
 
             ' The stronger warning appears only when current claims are created and the payment
             ' type is TimeList.
-            If (contractInfo.PaymentType = DBCommon.PaymentTypeName(DBCommon.PaymentType.TimeList)) Then
+            If (contractInfo.PaymentType = DBCommon.PaymentTypeName(DBCommon.PaymentType.FromServicesRendered)) Then
 
                 message = "Для данного соглашения созданы текущие требования. При удалении соглашения, потребуется удалить текущие требования вручную. Удалить соглашение?"
             End If

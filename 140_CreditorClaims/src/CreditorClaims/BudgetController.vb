@@ -68,7 +68,7 @@ Public Class BudgetController
             Case "DClick", "BEnter", "Settings"
                 ' Settings open only on projected or real expense rows. A superuser may open any
                 ' such row; other users may open only custom items.
-                If (ParentControl.State(BudgetItemExpense.ProjectedExpense) OrElse ParentControl.State(BudgetItemExpense.RealExpense)) Then
+                If (ParentControl.State(BudgetItemExpense.Income) OrElse ParentControl.State(BudgetItemExpense.Outcome)) Then
                     If WorkspaceState.IsSuperuser Then
                         Return True
                     End If
@@ -114,7 +114,7 @@ Public Class BudgetController
                     Case "DClick", "BEnter", "Settings"
                         ' "E" is passed for projected expense items and "I" for all others.
                         Dim item_type As String = "I"
-                        If DirectCast(ParentControl.State, BudgetItemState).CurrentBudgetItem._expense = BudgetItemExpense.ProjectedExpense Then
+                        If DirectCast(ParentControl.State, BudgetItemState).CurrentBudgetItem._expense = BudgetItemExpense.Income Then
                             item_type = "E"
                         End If
                         EditBudgetItemVersions(False, item_type)
@@ -130,7 +130,7 @@ Public Class BudgetController
                         PrintBudget()
                     Case "CreateItem", "BInsert"
                         Dim item_type As String = "I"
-                        If DirectCast(ParentControl.State, BudgetItemState).CurrentBudgetItem._expense = BudgetItemExpense.ProjectedExpense Then
+                        If DirectCast(ParentControl.State, BudgetItemState).CurrentBudgetItem._expense = BudgetItemExpense.Income Then
                             item_type = "E"
                         End If
                         EditBudgetItemVersions(True, item_type)
@@ -326,13 +326,13 @@ Public Class BudgetController
     ''' </summary>
     Public Function CalcExpenseTotal(ByVal type As BudgetItemExpense, ByVal budget_id As Guid) As Decimal
         Select Case type
-            Case BudgetItemExpense.ProjectedExpense
+            Case BudgetItemExpense.Income
                 With New AccountTransactionBO.OutcomeCalculator(ParentControl.State.ManagerProcedureCache.ManagerProcedure(0).manproc_id)
                     Dim Sum As Decimal = .CalcTotalAtDateForCategory(Util.ParseDate(ParentControl.mtbDateModif.Text, Util.DateFormat.ShortDate), budget_id)
                     Return Sum
                 End With
 
-            Case BudgetItemExpense.RealExpense
+            Case BudgetItemExpense.Outcome
                 With New AccountTransactionBO.IncomeCalculator(ParentControl.State.ManagerProcedureCache.ManagerProcedure(0).manproc_id)
                     Dim Sum As Decimal = .CalcTotalAtDateForCategory(Util.ParseDate(ParentControl.mtbDateModif.Text, Util.DateFormat.ShortDate), budget_id)
                     Return Sum
@@ -345,14 +345,14 @@ Public Class BudgetController
 
     Public Function CalcExpenseByCategory(ByVal groupTitle As String, ByVal expense As BudgetItemExpense, ByVal budget_id As Guid) As Decimal
         Select Case expense
-            Case BudgetItemExpense.ProjectedExpense
+            Case BudgetItemExpense.Income
                 With New OutsourceVolumeCalculator(ParentControl.State.ManagerProcedureCache.ManagerProcedure(0))
                     ' Outsourcing volume is counted with no upper date limit, but is bounded by
                     ' the end date field.
                     Return .CalcTotalAtDateForCategory(Date.MaxValue, budget_id, Util.ParseDate(ParentControl.txtDateEnd.Text, Util.DateFormat.ShortDate), False)
                 End With
 
-            Case BudgetItemExpense.RealExpense
+            Case BudgetItemExpense.Outcome
                 ' Real expense is only computed for the debtor return group, as the sum of debtor
                 ' price balances. An empty list gives 0.
                 If DBCommon.ItemTypeName(BudgetItemType.Возврат_от_дебитора) = groupTitle Then

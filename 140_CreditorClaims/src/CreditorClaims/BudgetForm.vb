@@ -256,10 +256,10 @@ Public Class BudgetForm
         ' Known expense codes are replaced by their descriptions. Other titles are left as they
         ' are.
         Select Case eventArgs.Group.Title
-            Case DBCommon.BudgetItemExpense.ДоходныйРасход
-                eventArgs.Group.Title = CodeAndDescriptionAttribute.GetDescription(DBCommon.BudgetItemExpense.ДоходныйРасход)
-            Case DBCommon.BudgetItemExpense.РасходПоСделке
-                eventArgs.Group.Title = CodeAndDescriptionAttribute.GetDescription(DBCommon.BudgetItemExpense.РасходПоСделке)
+            Case DBCommon.BudgetItemExpense.Income
+                eventArgs.Group.Title = CodeAndDescriptionAttribute.GetDescription(DBCommon.BudgetItemExpense.Income)
+            Case DBCommon.BudgetItemExpense.Outcome
+                eventArgs.Group.Title = CodeAndDescriptionAttribute.GetDescription(DBCommon.BudgetItemExpense.Outcome)
             Case 4
                 eventArgs.Group.Title = String.Empty
             Case Else
@@ -455,9 +455,9 @@ Public Class BudgetForm
         ' если это не итого
         If Not mRow._is_total Then
             Select Case mRow._expense
-                Case DBCommon.BudgetItemExpense.ДоходныйРасход
+                Case DBCommon.BudgetItemExpense.Income
                     FillDetailGrid(mRow, "I", eventArgs.Grid)
-                Case DBCommon.BudgetItemExpense.РасходПоСделке
+                Case DBCommon.BudgetItemExpense.Outcome
                     FillDetailGrid(mRow, "E", eventArgs.Grid)
             End Select
         End If
@@ -477,18 +477,18 @@ Public Class BudgetForm
             Dim sumContract As Decimal = CDec(mRowNew.Cells("real_expense").Value)
             Dim sumPlan As Decimal = CDec(mRowNew.Cells("total_expense").Value)
             Select Case budgetItemRow._expense
-                Case DBCommon.BudgetItemExpense.ДоходныйРасход
-                    sumContract = mController.CalcExpenseTotal(DBCommon.BudgetItemExpense.ДоходныйРасход, budgetsettings.category_id)
+                Case DBCommon.BudgetItemExpense.Income
+                    sumContract = mController.CalcExpenseTotal(DBCommon.BudgetItemExpense.Income, budgetsettings.category_id)
                     sumContract = CInt(IIf(sumContract < 0, -1, 1)) * sumContract
-                    sumPlan = mController.CalcExpenseByCategory(budgetsettings.category_name, DBCommon.BudgetItemExpense.ДоходныйРасход, budgetsettings.category_id)
+                    sumPlan = mController.CalcExpenseByCategory(budgetsettings.category_name, DBCommon.BudgetItemExpense.Income, budgetsettings.category_id)
                     sumPlan = CInt(IIf(sumPlan < 0, -1, 1)) * sumPlan
-                Case DBCommon.BudgetItemExpense.РасходПоСделке
+                Case DBCommon.BudgetItemExpense.Outcome
                     ' For deal expenses, the plan also includes the claims total for the same
                     ' category name.
-                    sumPlan = mController.CalcExpenseByCategory(budgetsettings.category_name, DBCommon.BudgetItemExpense.РасходПоСделке, budgetsettings.category_id) + _
+                    sumPlan = mController.CalcExpenseByCategory(budgetsettings.category_name, DBCommon.BudgetItemExpense.Outcome, budgetsettings.category_id) + _
                                                                           mController.CalcClaimsTotal(budgetsettings.category_name)
                     sumPlan = CInt(IIf(sumPlan < 0, -1, 1)) * sumPlan
-                    sumContract = mController.CalcExpenseTotal(DBCommon.BudgetItemExpense.РасходПоСделке, budgetsettings.category_id)
+                    sumContract = mController.CalcExpenseTotal(DBCommon.BudgetItemExpense.Outcome, budgetsettings.category_id)
                     sumContract = CInt(IIf(sumContract < 0, -1, 1)) * sumContract
             End Select
             mRowNew.Cells("real_expense").Value = sumContract

@@ -140,14 +140,14 @@ Namespace CreditorClaims
                             item.projected_expense = SubtractNotBelowZero(item.total_expense, item.real_expense)
                             item.projected_expense = item.projected_expense * CInt(IIf(item.projected_expense < 0, -1, 1))
 #End Region
-#Region " BudgetItemExpense.OutcomeInProcedure "
-                        Case BudgetItemExpense.OutcomeInProcedure
+#Region " BudgetItemExpense.Outcome "
+                        Case BudgetItemExpense.Outcome
                             ' The outcome total adds outsourcing volume to matching creditor
                             ' claims.
                             item.total_expense = CalcTotalOutsourceAndOptimizeAtCurrentDate(item.itemtype_id) + CalcTotalDebitorDebtAtCurrentDate(item.itemtype_id)
                             item.total_expense = item.total_expense * CInt(IIf(item.total_expense < 0, -1, 1))
 
-                            item.real_expense = CalcTotalByCategory(item.itemtype_id, BudgetItemExpense.OutcomeInProcedure)
+                            item.real_expense = CalcTotalByCategory(item.itemtype_id, BudgetItemExpense.Outcome)
                             item.real_expense = item.real_expense * CInt(IIf(item.real_expense < 0, -1, 1))
 
                             item.projected_expense = SubtractNotBelowZero(item.total_expense, item.real_expense)
@@ -169,13 +169,13 @@ Namespace CreditorClaims
             incomeTotalSumm.real_expense = CType(hashItem("real_expense_income"), Decimal)
             incomeTotalSumm.projected_expense = CType(hashItem("projected_expense_income"), Decimal)
 
-            Dim outcomeTotalSumm As BudgetItemDS.BudgetItemRow = CType(ParentControl.BudgetItems.BudgetItem.Select("_expense=" & BudgetItemExpense.OutcomeInProcedure & _
+            Dim outcomeTotalSumm As BudgetItemDS.BudgetItemRow = CType(ParentControl.BudgetItems.BudgetItem.Select("_expense=" & BudgetItemExpense.Outcome & _
                                                                "AND _is_total=" & True), BudgetItemDS.BudgetItemRow())(0)
             outcomeTotalSumm.total_expense = CType(hashItem("total_expense_outcome"), Decimal)
             outcomeTotalSumm.real_expense = CType(hashItem("real_expense_outcome"), Decimal)
             outcomeTotalSumm.projected_expense = CType(hashItem("projected_expense_outcome"), Decimal)
 
-            Dim totalSumm As BudgetItemDS.BudgetItemRow = CType(ParentControl.BudgetItems.BudgetItem.Select("_expense=" & BudgetItemExpense.Total & _
+            Dim totalSumm As BudgetItemDS.BudgetItemRow = CType(ParentControl.BudgetItems.BudgetItem.Select("_expense=" & BudgetItemExpense.Deficit & _
                                                                 "AND _is_total=" & True), BudgetItemDS.BudgetItemRow())(0)
 
             ' The net row is income minus outcome, kept signed, so it can be negative.
@@ -195,8 +195,8 @@ Namespace CreditorClaims
                     Dim dateCalc As DateTime = Util.ParseDate(ParentControl.mtbDateModif.Text)
                     Return iCalc.CalcTotalAtDate(dateCalc, GetCategoryIdsByBudgetItemId(dificationId))
 #End Region
-#Region " BudgetItemExpense.OutcomeInProcedure "
-                Case BudgetItemExpense.OutcomeInProcedure
+#Region " BudgetItemExpense.Outcome "
+                Case BudgetItemExpense.Outcome
                     Dim o_calc As New AccountTransactionBO.OutcomeCalculator(_managerProcedureCache.ManagerProcedure(0).manproc_id)
                     Dim dateCalc As DateTime = Util.ParseDate(ParentControl.mtbDateModif.Text)
                     Return o_calc.CalcTotalAtDate(dateCalc, GetCategoryIdsByBudgetItemId(dificationId))

@@ -193,7 +193,7 @@ Public Class BudgetSettingsForm
                 .custom = Not m_IsCreate
                 ' Index 0 is stored as Income and any other index as Expense, matching "I" and "E"
                 ' in the combo handler.
-                .expense_type = CInt(IIf(cbExpenseType.SelectedIndex = 0, DBCommon.BudgetItemExpense.Income, DBCommon.BudgetItemExpense.Expense))
+                .expense_type = CInt(IIf(cbExpenseType.SelectedIndex = 0, DBCommon.BudgetItemExpense.Income, DBCommon.BudgetItemExpense.Outcome))
                 .procedure_id = m_ProcedureID
                 .name = txtName.Text.Trim
             End With

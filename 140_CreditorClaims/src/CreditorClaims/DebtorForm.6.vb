@@ -164,7 +164,7 @@ Partial Public Class DebtorForm
                 Try
                     sl = DBCommon.SecurityLevelByName(CType(cbSecurityLevels.SelectedItem, String))
                 Catch
-                    sl = DBCommon.SecurityLevels.Standart
+                    sl = DBCommon.SecurityLevels.NotSet
                 End Try
                 DBCommon.SetDbValue(r, "securitylevel", CInt(sl).ToString, DBCommon.DBTypeEnum.Integer)
 

@@ -358,13 +358,13 @@ Namespace CreditorClaims
                 Case Is = DBCommon.ContactType.Other
                     MyBase.Analytics.SearchInAnalytics = True
                 Case Is = DBCommon.ContactType.Tax
-                    MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Регистраторы.ToString
+                    MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Предприятие.ToString
                     MyBase.Analytics.SearchInAnalytics = True
                 Case Is = DBCommon.ContactType.Bank
                     MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Банки.ToString
                     MyBase.Analytics.SearchInAnalytics = True
                 Case Is = DBCommon.ContactType.Commissioner
-                    MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.АУ.ToString
+                    MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.ГосударственныйОрган.ToString
                     MyBase.Analytics.SearchInAnalytics = True
                 Case Is = DBCommon.ContactType.SelfRegulatoryOrganization
                     MyBase.Analytics.SearchInAnalytics = True

@@ -217,7 +217,7 @@ Namespace CreditorClaims
         Public Sub New()
             Title = "Кредитные организации"
             Me.IsCreateNewObject = True
-            Me.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Banks.ToString()
+            Me.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Банки.ToString()
             Me.Analytics.SearchInAnalytics = True
             Me.Columns = New ColumnInfo() _
                     {New ColumnInfo("ContactFullName", "Наименование", 100, True, True, , SortDirection.Ascending), _

@@ -1170,7 +1170,7 @@ Public Class ProcedureTeamPropsForm
     Private Sub CheckEnablePanelRewardCondition()
         Dim selectedPaymentType As PaymentType
         If (cmbPaymentType IsNot Nothing) AndAlso System.Enum.TryParse(CStr(cmbPaymentType.SelectedIndex), selectedPaymentType) AndAlso (pnlRewardCondition IsNot Nothing) Then
-            pnlRewardCondition.Visible = Not selectedPaymentType = PaymentType.NoReward
+            pnlRewardCondition.Visible = Not selectedPaymentType = PaymentType.FreeOfCharge
         End If
     End Sub
     ''' <summary>
@@ -1384,7 +1384,7 @@ Public Class ProcedureTeamPropsForm
         If DateIsValid(mtbDealStartDate, False) Then
             currentPayDate = Util.ParseDate(mtbDealStartDate.Text)
         Else
-            If Not cbRegularity.SelectedItem.Equals(ContractRegularity.Unique) Then
+            If Not cbRegularity.SelectedItem.Equals(ContractRegularity.OneTime) Then
                 Alert.Info(Me, "Необходимо заполнить дату начала действия договора")
                 DialogResult = Windows.Forms.DialogResult.None
                 Cursor = Cursors.Default
@@ -1698,9 +1698,9 @@ Public Class ProcedureTeamPropsForm
                 contractPaymentTypeString = contractPaymentTypeString & txtSalary.Text & " рублей в час"
             Else
                 If cmbPaymentType.SelectedIndex.Equals(2) Then
-                    contractPaymentTypeString = contractPaymentTypeString & PaymentTypeName(PaymentType.PercentNumeric)
+                    contractPaymentTypeString = contractPaymentTypeString & PaymentTypeName(PaymentType.Percent)
                 Else
-                    contractPaymentTypeString = contractPaymentTypeString & PaymentTypeName(PaymentType.PercentInstallment)
+                    contractPaymentTypeString = contractPaymentTypeString & PaymentTypeName(PaymentType.Percent)
                 End If
             End If
         End If

@@ -36,7 +36,7 @@ namespace App.Payments
             var ExtrafloatingAssets = AssetsTotals.ExtrafloatingAssets(lsAssetsTotals);
             var FloatingAssets = AssetsTotals.FloatingAssets(lsAssetsTotals);
             // Guid.Empty marks this as a synthetic grand-total node, not a stored item group.
-            var AllItems = new AssetsTotals(Guid.Empty, "Всего имущества", AssetsType.ASSETS, AssetsTag.NONE);
+            var AllItems = new AssetsTotals(Guid.Empty, "Всего имущества", AssetsType.ASSETS, AssetsTag.None);
             // Pledged totals are built from the item list on their own, not from the group tree,
             // so they are not bounded by the non-current and current split.
             var DepositTotals = AssetsTotals.CreateDepositTotals(oItemListDS);
@@ -236,7 +236,7 @@ namespace App.Payments
 
             // This is the same synthetic grand-total node as in BuildFromProcedure, and it has the
             // same ordering need: add the subgroups first, then read the totals.
-            var AllItems = new AssetsTotals(Guid.Empty, "Всего имущества", AssetsType.ASSETS, AssetsTag.NONE);
+            var AllItems = new AssetsTotals(Guid.Empty, "Всего имущества", AssetsType.ASSETS, AssetsTag.None);
             var DepositTotals = AssetsTotals.CreateDepositTotals(oItemListDS);
             // This must run before the result initializer reads AllItems totals.
             AllItems.AddSubGroup(ExtrafloatingAssets);
@@ -440,7 +440,7 @@ namespace App.Payments
             {
                 // The group kind is cast straight to AssetsType, so the stored kind values must
                 // match that enum.
-                var oAssetsTotals = new AssetsTotals(group.group_id, group.name, (AssetsType)group.kind, AssetsTag.NONE);
+                var oAssetsTotals = new AssetsTotals(group.group_id, group.name, (AssetsType)group.kind, AssetsTag.None);
                 if (oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt))
                 {
                     // Debtor debt totals come from the debts marked as included, not from the item

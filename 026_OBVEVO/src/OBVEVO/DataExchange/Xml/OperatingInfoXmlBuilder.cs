@@ -418,7 +418,7 @@ namespace OBVEVO.DataExchange.Xml
                 case (int)DBCommon.CreditorRegistryState.INCLUDE_WITHOUT_ANY_LAWSUIT:
                 case (int)DBCommon.CreditorRegistryState.INCLUDE_WITH_LAWSUIT:
                 case (int)DBCommon.CreditorRegistryState.CONFIRMED:
-                    return part == (int)DBCommon.ClaimPart.main ? true : false;
+                    return part == (int)DBCommon.ClaimPart.Main ? true : false;
             }
 
             return false;
@@ -637,20 +637,20 @@ namespace OBVEVO.DataExchange.Xml
                 case (int)DBCommon.CreditorRegistryState.OUT_REJECT:
                     return "2"; // Отклонено вне реестра
                 case (int)DBCommon.CreditorRegistryState.INCLUDE_WITHOUT_ANY_LAWSUIT:
-                    return (part == (int)DBCommon.ClaimPart.percent) ? "3.1" : "3"; // Признано обоснованным после проверки и включено в реестр
+                    return (part == (int)DBCommon.ClaimPart.Percent) ? "3.1" : "3"; // Признано обоснованным после проверки и включено в реестр
                 case (int)DBCommon.CreditorRegistryState.INCLUDE_WITH_LAWSUIT:
                     if (isExclude)
-                        return (part == (int)DBCommon.ClaimPart.percent) ? "4.1" : "4"; // Исключено из реестра
+                        return (part == (int)DBCommon.ClaimPart.Percent) ? "4.1" : "4"; // Исключено из реестра
                     else
-                        return (part == (int)DBCommon.ClaimPart.percent) ? "3.1" : "3"; // Признано обоснованным после проверки и включено в реестр
+                        return (part == (int)DBCommon.ClaimPart.Percent) ? "3.1" : "3"; // Признано обоснованным после проверки и включено в реестр
                 case (int)DBCommon.CreditorRegistryState.OUT_CONFIRMED:
                     return "1"; // Признано обоснованным вне реестра
                 case (int)DBCommon.CreditorRegistryState.OUT_REJECT_CONFIRMED:
                     return "2"; // Отклонено вне реестра
                 case (int)DBCommon.CreditorRegistryState.CONFIRMED:
-                    return (part == (int)DBCommon.ClaimPart.percent) ? "3.1" : "3"; // Включено в реестр
+                    return (part == (int)DBCommon.ClaimPart.Percent) ? "3.1" : "3"; // Включено в реестр
                 case (int)DBCommon.CreditorRegistryState.EXCLUDED_CONFIRMED:
-                    return (part == (int)DBCommon.ClaimPart.percent) ? "4.1" : "4"; // Исключено из реестра
+                    return (part == (int)DBCommon.ClaimPart.Percent) ? "4.1" : "4"; // Исключено из реестра
             }
             return "3";
         }

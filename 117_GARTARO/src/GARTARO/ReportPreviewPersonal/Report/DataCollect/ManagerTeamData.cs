@@ -90,18 +90,18 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 // into the row, so later calls that receive this row see it too.
                 if (row.Ispayment_typeNull())
                 {
-                    row.payment_type = (long)DBCommon.PaymentType.MonetaryBonus;
+                    row.payment_type = (long)DBCommon.PaymentType.FixedSum;
                 }
 
                 // Row amounts go into totals by type. Hourly payments go to the hourly total. A
                 // bonus goes to the quarterly or monthly total, or to the one-time total for any
                 // other regularity, including a null one. Other payment types add nothing. A null
                 // amount adds 0.
-                if (row.payment_type == (long)DBCommon.PaymentType.HourlyPayment)
+                if (row.payment_type == (long)DBCommon.PaymentType.HourlyPay)
                 {
                     amountTotalHour += !row.IsamountNull() ? row.amount : 0;
                 }
-                else if (row.payment_type == (long)DBCommon.PaymentType.MonetaryBonus)
+                else if (row.payment_type == (long)DBCommon.PaymentType.FixedSum)
                 {
                     if (row.regularity == (long)DBCommon.ContractRegularity.Quarterly)
                     {
@@ -133,11 +133,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                             // Add-ons store type and regularity as display names, so they are
                             // compared with the names from DBCommon, not with the numeric codes
                             // used for the row.
-                            if (type == DBCommon.PaymentTypeName(DBCommon.PaymentType.HourlyPayment))
+                            if (type == DBCommon.PaymentTypeName(DBCommon.PaymentType.HourlyPay))
                             {
                                 amountTotalHour += amount;
                             }
-                            else if (type == DBCommon.PaymentTypeName(DBCommon.PaymentType.MonetaryBonus))
+                            else if (type == DBCommon.PaymentTypeName(DBCommon.PaymentType.FixedSum))
                             {
                                 if (item.Regularity == DBCommon.ContractRegularityName(DBCommon.ContractRegularity.Quarterly))
                                 {
@@ -282,16 +282,16 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 // buffered row.
                 if (row.Ispayment_typeNull())
                 {
-                    row.payment_type = (long)DBCommon.PaymentType.MonetaryBonus;
+                    row.payment_type = (long)DBCommon.PaymentType.FixedSum;
                 }
 
                 // Hourly payments go to the hourly total. A bonus goes to quarterly, monthly or,
                 // for any other regularity, one-time. Other types add nothing.
-                if (row.payment_type == (long)DBCommon.PaymentType.HourlyPayment)
+                if (row.payment_type == (long)DBCommon.PaymentType.HourlyPay)
                 {
                     amountTotalHour += !row.IsamountNull() ? row.amount : 0;
                 }
-                else if (row.payment_type == (long)DBCommon.PaymentType.MonetaryBonus)
+                else if (row.payment_type == (long)DBCommon.PaymentType.FixedSum)
                 {
                     if (row.regularity == (long)DBCommon.ContractRegularity.Quarterly)
                     {
@@ -318,11 +318,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         decimal amount;
                         if (Decimal.TryParse(item.Amount, out amount))
                         {
-                            if (type == DBCommon.PaymentTypeName(DBCommon.PaymentType.HourlyPayment))
+                            if (type == DBCommon.PaymentTypeName(DBCommon.PaymentType.HourlyPay))
                             {
                                 amountTotalHour += amount;
                             }
-                            else if (type == DBCommon.PaymentTypeName(DBCommon.PaymentType.MonetaryBonus))
+                            else if (type == DBCommon.PaymentTypeName(DBCommon.PaymentType.FixedSum))
                             {
                                 if (item.Regularity == DBCommon.ContractRegularityName(DBCommon.ContractRegularity.Quarterly))
                                 {

@@ -116,7 +116,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             AssetsTag assetsTag;
             // The tag column is converted through its string form. A value that does not parse, or
             // NONE, yields no subgroup line.
-            if (Enum.TryParse(itemRow.tag.ToString(), out assetsTag) && assetsTag != AssetsTag.NONE)
+            if (Enum.TryParse(itemRow.tag.ToString(), out assetsTag) && assetsTag != AssetsTag.None)
             {
                 LogDescriptionHelper.AppendSeparated(sb, "Подгруппа: {0}", CodeAndDescriptionAttribute.GetDescription(assetsTag));
             }
