@@ -304,13 +304,13 @@ namespace OBVEVO.DBUpdate.MailUpdate
             DBCommon.RequestTypeEnum typeRequest = (DBCommon.RequestTypeEnum)typeReq;
             switch (typeRequest)
             {
-                case DBCommon.RequestTypeEnum.ПереченьНаименованийИсключительныхПравИныхПравНаРезультатыИнтеллектуальнойДеятельностиИСредстванИндивидуализации:
+                case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Rospatent:
                     reportString = string.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты интеллектуальной деятельности в {0}", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
                     break;
-                case DBCommon.RequestTypeEnum.ЗапросОКолиЧестведенежнЫхСРедствнаСЧЕтеДолжникаВБанкеИлиИномКредитномУЧреждении:
+                case OBVEVO.Domain.PacketRequest.RequestTypeEnum.BankRequest:
                     reportString = string.Format("Направлен запрос в {0} о наличии денежных средств на счете", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
                     break;
-                case DBCommon.RequestTypeEnum.УведомлениеОВведении:
+                case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Director:
                     if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
                      || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew))
                     {
@@ -326,7 +326,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                         reportString = string.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", StringUtils.GetTextToPadezh(mail.sender, Padezh.ИменительныйПадеж));
                     }
                     break;
-                case DBCommon.RequestTypeEnum.УведомлениеОВведенииПроцедурБанкротстваИнвентаризациИПодачиЗаявлениеОПризнаниииДолжникаБанкиртомИВведенииРеструктуризацииДолгов:
+                case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Debtor:
                     if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization))
                     {
                         reportString = "Направлен запрос должнику с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу финансовому управляющему всех имеющихся банковских карт, ценных бумаг, товарно-материальных и иных ценностей.";
@@ -334,7 +334,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                     // For other procedure types this request gives an empty sentence, so
                     // include_report is not set.
                     break;
-                case DBCommon.RequestTypeEnum.Иное:
+                case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Other:
                     reportString = "Направлен";
                     // The verb ending agrees with the document: "Направлена" for a name containing
                     // "заявка", "Направлен" for one containing "запрос", otherwise "Направлено".

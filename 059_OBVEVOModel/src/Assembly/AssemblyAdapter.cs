@@ -2259,7 +2259,7 @@ namespace OBVEVO.Model.Assembly
                     BO.AssemblyBO.AgendaItem finalItem = new BO.AssemblyBO.AgendaItem();
                     // Request questions always use the ballot for including an additional question
                     // and are always marked as on the agenda.
-                    finalItem.BulletinType = DBCommon.BulletinTypes.бюллетеньПоВключениюДопВопроса;
+                    finalItem.BulletinType = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8;
                     finalItem.Title = item.названиеВопроса;
                     finalItem.InAgenda = true;
                     finalItem.IsWithSecuredCreditorVotes = item.учетГолосовЗалогКредиторов;
@@ -2417,35 +2417,35 @@ namespace OBVEVO.Model.Assembly
         private DBCommon.BulletinTypes _setBulletinType(string type)
         {
             // Unknown or null ballot names fall back to the simple ballot.
-            DBCommon.BulletinTypes typeResult = DBCommon.BulletinTypes.бюллетень1Простой;
+            DBCommon.BulletinTypes typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1;
             switch (type)
             {
                 case "бюллетень1Простой":
-                    typeResult = DBCommon.BulletinTypes.бюллетень1Простой;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1;
                     break;
                 case "бюллетень2СВариантамиРешений":
-                    typeResult = DBCommon.BulletinTypes.бюллетень2СВариантамиРешений;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin2;
                     break;
                 case "бюллетеньПоОпределениюКоличСоставаКомитетаКредиторов":
-                    typeResult = DBCommon.BulletinTypes.бюллетеньПоОпределениюКоличСоставаКомитетаКредиторов;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin3;
                     break;
                 case "бюллетеньОбИзбранииЧленовКомитетаКредиторов":
-                    typeResult = DBCommon.BulletinTypes.бюллетеньОбИзбранииЧленовКомитетаКредиторов;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin4;
                     break;
                 case "бюллетеньОСписанииДебиторскойЗадолженности":
-                    typeResult = DBCommon.BulletinTypes.бюллетеньОСписанииДебиторскойЗадолженности;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9;
                     break;
                 case "бюллетень1ПростойЗастройщик":
-                    typeResult = DBCommon.BulletinTypes.бюллетень1ПростойЗастройщик;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinBuilder;
                     break;
                 case "бюллетеньПоДопВопросам":
-                    typeResult = DBCommon.BulletinTypes.бюллетеньПоДопВопросам;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5;
                     break;
                 case "бюллетеньПоВключениюДопВопроса":
-                    typeResult = DBCommon.BulletinTypes.бюллетеньПоВключениюДопВопроса;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8;
                     break;
                 case "пользовательскийБюллетень":
-                    typeResult = DBCommon.BulletinTypes.Пользовательский;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinUser;
                     break;
             }
             return typeResult;

@@ -217,7 +217,7 @@ Public Class MailOutCreator
         ' include_report check above is case-sensitive and matches anywhere in the name.
         Dim regex As New Text.RegularExpressions.Regex("^ходатайство", Text.RegularExpressions.RegexOptions.IgnoreCase)
         If regex.IsMatch(mailoutrow.document_name) Then
-            DBCommon.SetDbValue(mailoutrow, "type_request", CInt(DBCommon.RequestTypeEnum.Ходатайство).ToString, DBCommon.DBTypeEnum.Number)
+            DBCommon.SetDbValue(mailoutrow, "type_request", CInt(OBVEVO.Domain.PacketRequest.RequestTypeEnum.PetitionToCourt).ToString, DBCommon.DBTypeEnum.Number)
         End If
 
         mailOutData.MailOut.AddMailOutRow(mailoutrow)
@@ -342,7 +342,7 @@ Public Class MailOutCreator
     Private Function IsExcludedFromReport(requestType As Integer, recipientTitle As String, kind As Integer) As Boolean
         ' Titles are compared exactly and case-sensitively here, unlike GetRequestType, which
         ' lowercases first.
-        Return If(requestType = DBCommon.RequestTypeEnum.ФСС OrElse requestType = DBCommon.RequestTypeEnum.ПФР OrElse requestType = DBCommon.RequestTypeEnum.ССП OrElse requestType = DBCommon.RequestTypeEnum.ЗАГС OrElse requestType = DBCommon.RequestTypeEnum.ЦККИ_черезБКИ OrElse requestType = DBCommon.RequestTypeEnum.СФР OrElse recipientTitle.Equals("ЕГРЮЛ") OrElse recipientTitle.Equals("Коммерсант") OrElse recipientTitle.Equals("УВМ") OrElse recipientTitle.Equals("АО ""НСИС""") OrElse recipientTitle.Equals("БКИ") OrElse kind = PartyKind.Manager OrElse kind = PartyKind.Deptor OrElse kind = PartyKind.Head, True, False)
+        Return If(requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.SocialInsurance OrElse requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.PensionFund OrElse requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Bailiffs OrElse requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.RegistryOffice OrElse requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.CKKI OrElse requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.SFR OrElse recipientTitle.Equals("ЕГРЮЛ") OrElse recipientTitle.Equals("Коммерсант") OrElse recipientTitle.Equals("УВМ") OrElse recipientTitle.Equals("АО ""НСИС""") OrElse recipientTitle.Equals("БКИ") OrElse kind = PartyKind.Manager OrElse kind = PartyKind.Deptor OrElse kind = PartyKind.Head, True, False)
     End Function
     Private Sub GetRequestType(recipientTitle As String, ByRef requestType As Integer)
         ' An unmatched title leaves requestType unchanged. Callers start with 0.
@@ -350,63 +350,63 @@ Public Class MailOutCreator
             Case "ифнс"
                 requestType = DBCommon.RequestTypeEnum.ИФНС
             Case "гибдд"
-                requestType = DBCommon.RequestTypeEnum.ГИБДД
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Transport
             Case "фсс"
-                requestType = DBCommon.RequestTypeEnum.ФСС
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.SocialInsurance
             Case "пенсионный фонд"
-                requestType = DBCommon.RequestTypeEnum.ПФР
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.PensionFund
             Case "ссп"
-                requestType = DBCommon.RequestTypeEnum.ССП
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Bailiffs
             Case "руководителю"
-                requestType = DBCommon.RequestTypeEnum.РуководителюДолжника
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Director
             Case "должнику"
-                requestType = DBCommon.RequestTypeEnum.Должнику
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Debtor
             Case "росреестр"
-                requestType = DBCommon.RequestTypeEnum.Росреестр
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.RealEstate
             Case "гимс"
-                requestType = DBCommon.RequestTypeEnum.ГИМС
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.GIMS
             Case "гостехнадзор"
-                requestType = DBCommon.RequestTypeEnum.Гостехнадзор
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Gostekhnadzor
             Case "росимущество"
-                requestType = DBCommon.RequestTypeEnum.Росимущество
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Rosimushchestvo
             Case "егрн"
-                requestType = DBCommon.RequestTypeEnum.ЕГРН
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.EGRN
             Case "загс"
-                requestType = DBCommon.RequestTypeEnum.ЗАГС
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.RegistryOffice
             Case "бти"
-                requestType = DBCommon.RequestTypeEnum.БТИ
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.BTI
             Case "роспатент"
-                requestType = DBCommon.RequestTypeEnum.Роспатент
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Rospatent
             Case "ростехнадзор"
-                requestType = DBCommon.RequestTypeEnum.Ростехнадзор
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Rostechnadzor
             Case "ломбард"
-                requestType = DBCommon.RequestTypeEnum.Ломбард
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Pawnshop
             Case "службу занятости"
-                requestType = DBCommon.RequestTypeEnum.ЦентрЗанятости
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.EmploymentService
             Case "администрацию"
-                requestType = DBCommon.RequestTypeEnum.Администрация
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Administration
             Case "работодателю"
-                requestType = DBCommon.RequestTypeEnum.Работодатель
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Employer
             Case "депозитарию"
-                requestType = DBCommon.RequestTypeEnum.Депозитарий
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Depositary
             Case "регистратору ценных бумаг"
-                requestType = DBCommon.RequestTypeEnum.РегистраторЦенныхБумаг
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.SecuritiesRegistrar
             Case "бки"
-                requestType = DBCommon.RequestTypeEnum.БКИ
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.BKI
             Case "увм"
-                requestType = DBCommon.RequestTypeEnum.УВМ
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.UVM
             Case "ао ""нсис"""
-                requestType = DBCommon.RequestTypeEnum.АО_НСИС
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.NSIS
             Case "росгвардию"
-                requestType = DBCommon.RequestTypeEnum.Росгвардия
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Regardie
             Case "росавиацию"
-                requestType = DBCommon.RequestTypeEnum.Росавиация
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Aviation
             Case "банк"
-                requestType = DBCommon.RequestTypeEnum.Банк
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.BankRequest
             Case "цкки через бки"
-                requestType = DBCommon.RequestTypeEnum.ЦККИ_черезБКИ
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.CKKI
             Case "сфр"
-                requestType = DBCommon.RequestTypeEnum.СФР
+                requestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.SFR
         End Select
     End Sub
 

@@ -200,9 +200,9 @@ Namespace CreditorClaims
             Dim RV As New RequestDescriptionBuilder(AMAState.ProcedureID, AMAState.ProcedureID)
 
             mDR.document_name = "Запрос должнику"
-            mDR.type_request = 13 ' RequestTypeEnum.Debtor
+            mDR.type_request = 13 ' OBVEVO.Domain.PacketRequest.RequestTypeEnum.Debtor
             mDR.include_report = True
-            mDR.report_string = RV.BuildRequestText(DBCommon.RequestTypeEnum.Debtor, String.Empty, String.Empty, RequestDescriptionBuilder.SpouseRelation.None, False, False)
+            mDR.report_string = RV.BuildRequestText(OBVEVO.Domain.PacketRequest.RequestTypeEnum.Debtor, String.Empty, String.Empty, RequestDescriptionBuilder.SpouseRelation.None, False, False)
             mDR.sender = StringUtils.FullName(deptor.first_name, deptor.middle_name, deptor.last_name)
             mDR.sender_address = StringUtils.GetFullAddress(deptor.post_index, deptor.region1, deptor.city, deptor.a_address)
         End If

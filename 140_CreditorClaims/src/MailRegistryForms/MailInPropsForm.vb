@@ -596,7 +596,7 @@ Public Class MailInPropsForm
 
     Private Sub ApplyReplyRow(row As DataRow)
         comboTypeRequest.SelectedValue = RequestCodes.NormalizeRequestType(DBCommon.IntDBValue(row, "type_request", 0))
-        If comboTypeRequest.SelectedValue = DBCommon.RequestTypeEnum.Debtor Then
+        If comboTypeRequest.SelectedValue = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Debtor Then
             ' For a request addressed to the debtor, the sender is the debtor's name plus the
             ' manager's full name, not the outgoing's sender.
             linkSender.txtText.Text = String.Format("{0}, {1}", DebtorRow.name, DeptorBO.GetDebtorManagerFullName(DebtorRow))
@@ -629,7 +629,7 @@ Public Class MailInPropsForm
     Private Sub ReplySearch_ChangeSelectItem(row As DataRow)
         If _replyEventsEnabled Then
             comboTypeRequest.SelectedValue = RequestCodes.NormalizeRequestType(DBCommon.IntDBValue(row, "type_request", 0))
-            If comboTypeRequest.SelectedValue = DBCommon.RequestTypeEnum.Debtor Then
+            If comboTypeRequest.SelectedValue = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Debtor Then
                 linkSender.txtText.Text = String.Format("{0}, {1}", DebtorRow.name, DeptorBO.GetDebtorManagerFullName(DebtorRow))
             ElseIf String.IsNullOrEmpty(DBCommon.StringDBValue(row, "sender", DBCommon.DBTypeEnum.String)) Then
                 linkSender.txtText.Text = _mailInRow.sender
@@ -1326,9 +1326,9 @@ Public Class MailInPropsForm
             Return
         End If
         Select Case CType(comboTypeRequest.SelectedValue, DBCommon.RequestTypeEnum)
-            Case DBCommon.RequestTypeEnum.Pawnshop
+            Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Pawnshop
                 SetStandardMeasureText(ReplyInfoPrefix & "договоры займа и договоры хранения вещей в отношении должника не заключались.")
-            Case DBCommon.RequestTypeEnum.EmploymentCenter
+            Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.EmploymentService
                 SetStandardMeasureText(ReplyInfoPrefix & "пособие по безработице должнику не выплачивается.")
             Case DBCommon.RequestTypeEnum.Rent
                 If _isSpouseRequest Then
@@ -1336,13 +1336,13 @@ Public Class MailInPropsForm
                     Return
                 End If
                 SetStandardMeasureText(ReplyInfoPrefix & "договоры аренды имущества в отношении должника не заключались.")
-            Case DBCommon.RequestTypeEnum.Other
+            Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Other
                 SetStandardMeasureText(ReplyInfoPrefix)
-            Case DBCommon.RequestTypeEnum.Bank
+            Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.BankRequest
                 SetStandardMeasureText(ReplyInfoPrefix & "отсутствуют сведения об открытых/закрытых счетах должника.")
-            Case DBCommon.RequestTypeEnum.Depository
+            Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Depositary
                 SetStandardMeasureText(ReplyInfoPrefix & "услуги по хранению сертификатов ценных бумаг или учету и переходу прав на ценные бумаги не оказывались.")
-            Case DBCommon.RequestTypeEnum.Registrar
+            Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.SecuritiesRegistrar
                 SetStandardMeasureText(ReplyInfoPrefix & "услуги по ведению и хранению реестра акционеров в отношении акций должника не оказывались.")
             Case Else
                 If _isSpouseRequest Then
@@ -1446,7 +1446,7 @@ Public Class MailInPropsForm
     Private Sub FillMeasureText()
         Dim requestType As DBCommon.RequestTypeEnum = CType(comboTypeRequest.SelectedValue, DBCommon.RequestTypeEnum)
         Select Case requestType
-            Case DBCommon.RequestTypeEnum.Bank
+            Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.BankRequest
                 txtMeasureText.Text = "представлены сведения об открытых/закрытых счетах должника. Остаток денежных средств на счетах должника на дату запроса составляет____ руб. Выписки по банковским счетам (не) предоставлены."
             Case DBCommon.RequestTypeEnum.CreditorClaim
                 Dim senderGenitive As String = StringUtils.GetTextToPadezh(linkSender.txtText.Text, OBVEVO.Domain.Declension.Padezh.Roditelny)

@@ -311,34 +311,34 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             switch (bulletinType)
             {
                 case "бюллетень1Простой":
-                    return BulletinTypes.Бюллетень1Простой;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1;
 
                 case "бюллетень2СВариантамиРешений":
-                    return BulletinTypes.Бюллетень2СВариантамиРешений;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin2;
 
                 case "бюллетеньПоОпределениюКоличСоставаКомитетаКредиторов":
-                    return BulletinTypes.КолСоставаКомитетаКредиторов;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin3;
 
                 case "бюллетеньОбИзбранииЧленовКомитетаКредиторов":
-                    return BulletinTypes.ИзбраниеЧленовКомитетаКредиторов;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin4;
 
                 case "бюллетеньОСписанииДебиторскойЗадолженности":
-                    return BulletinTypes.ДебиторОпределение;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9;
 
                 case "бюллетень1ПростойЗастройщик":
-                    return BulletinTypes.ЗастройщикБюллетень1Простой;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinBuilder;
 
                 case "бюллетеньПоДопВопросам":
-                    return BulletinTypes.БюллетеньПоДопВопросам;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5;
 
                 case "бюллетеньПоВключениюДопВопроса":
-                    return BulletinTypes.БюллетеньПоВключениюДопВопроса;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8;
 
                 case "пользовательскийБюллетень":
-                    return BulletinTypes.Пользовательский;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinUser;
 
                 default:
-                    return BulletinTypes.Бюллетень1Простой;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1;
             }
         }
 

@@ -105,7 +105,7 @@ Public Class RequestCodes
 
       ' Only the court petition type collapses to 0, which is the "Другое" entry in both title
       ' tables. Every other code is returned as given.
-      If enumGroupTitle = OBVEVO.Data.DBCommon.RequestTypeEnum.MPU_CreditorClaim_PetitionToCourt _
+      If enumGroupTitle = OBVEVO.Domain.PacketRequest.RequestTypeEnum.PetitionToCourt _
       Then
          Return 0
       Else

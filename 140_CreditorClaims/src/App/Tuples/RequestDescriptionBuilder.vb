@@ -156,7 +156,7 @@ Public Class RequestDescriptionBuilder
 
             Return result
 
-         Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_SendRequestToDebtor ' Запрос должнику
+         Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Debtor ' Запрос должнику
             ' The longer demand, which names cards and securities, is used only when either id is
             ' ReorganizatonProcedure.
             If Me._managerCase = DBCommon.GetGuid(ManagerProcedureType.PropertyRealization) OrElse
@@ -169,7 +169,7 @@ Public Class RequestDescriptionBuilder
                       "должника."
             End If
 
-         Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_SendRequestToLombard 'Запрос в ломбард
+         Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Pawnshop 'Запрос в ломбард
             Return "Направлен запрос о заключенных договорах займа и договорах хранения вещей в отношении " & _
                    String.Format("должника в {0}", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
 
@@ -188,7 +188,7 @@ Public Class RequestDescriptionBuilder
             Return "Направлен запрос о заключенных в отношении должника договорах аренды имущества " & _
             String.Format("в {0}.", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
 
-         Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestForWorkPlace 'Запрос работодателю
+         Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Employer 'Запрос работодателю
             Return "Направлен запрос о размере, порядке и сроках выплаты заработной платы должнику - " & _
             String.Format(" {0} (работодатель должника).", StringUtils.GetTextToPadezh(creditorName, Padezh.Дательный))
 
@@ -203,7 +203,7 @@ Public Class RequestDescriptionBuilder
          Case DBCommon.RequestTypeEnum.Undefined
             Return CreateDefaultMessage(creditorName, creditorAdress, efrsbFormat)
 
-         Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_PetitionToCourt 'Ходатайство в суд
+         Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.PetitionToCourt 'Ходатайство в суд
             ' creditorAdress supplies the body of the sentence after "Направлено". Its first
             ' character is lowered, so it must be non-empty or Chars(0) throws.
             Dim sbResult = New Text.StringBuilder(creditorAdress)
@@ -227,17 +227,17 @@ Public Class RequestDescriptionBuilder
             End If
 
 
-         Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_SendOtherRequest
+         Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Other
             ' The name is inserted as typed, without declension.
             Return $"Направлен запрос в {creditorName}"
 
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestToCredit _
          , DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestToTreasurySecurities _
          , DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestInSFS _
-         , DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestBKI _
-         , DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestNSIS _
-         , DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestToUVM _
-         , DBCommon.RequestTypeEnum.SendRequestInCKKI
+         , OBVEVO.Domain.PacketRequest.RequestTypeEnum.BKI _
+         , OBVEVO.Domain.PacketRequest.RequestTypeEnum.NSIS _
+         , OBVEVO.Domain.PacketRequest.RequestTypeEnum.UVM _
+         , OBVEVO.Domain.PacketRequest.RequestTypeEnum.CKKI
 
             If spouseType = SpouseRelation.Former OrElse
                spouseType = SpouseRelation.Spouse Then

@@ -2498,7 +2498,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                     // Suggestions are always treated as included in the agenda and always get this
                     // bulletin type, whatever their own settings.
-                    item.BulletinType = BulletinTypes.wizard600AdditionalQuestions;
+                    item.BulletinType = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5;
                     item.Title = si.названиеВопроса;
                     item.InAgenda = true;
                     item.IsWithSecuredCreditorVotes = si.учетГолосовЗалогКредиторов;
@@ -2679,18 +2679,18 @@ namespace GARTARO.Data.CS.CreditorMeeting
         private BulletinTypes GetBulletinType(string bulletinName)
         {
             // Unknown bulletin names fall back to the simple bulletin.
-            BulletinTypes ressult = BulletinTypes.bulletin1Simple;
+            BulletinTypes ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1;
             switch (bulletinName)
             {
-                case "бюллетень1Простой": ressult = BulletinTypes.bulletin1Simple; break;
-                case "бюллетень2СВариантамиРешений": ressult = BulletinTypes.bulletin2WithDecisionVariants; break;
-                case "бюллетеньПоОпределениюКоличСоставаКомитетаКредиторов": ressult = BulletinTypes.wizard300CreditCommCount; break;
-                case "бюллетеньОбИзбранииЧленовКомитетаКредиторов": ressult = BulletinTypes.wizard300ElectCreditComm; break;
-                case "бюллетеньОСписанииДебиторскойЗадолженности": ressult = BulletinTypes.wizardWriteOffReceivables; break;
-                case "бюллетень1ПростойЗастройщик": ressult = BulletinTypes.bulletin1SimpleBuilder; break;
-                case "бюллетеньПоДопВопросам": ressult = BulletinTypes.wizard600AdditionalQuestionsNew; break;
-                case "бюллетеньПоВключениюДопВопроса": ressult = BulletinTypes.wizard600AdditionalQuestions; break;
-                case "пользовательскийБюллетень": ressult = BulletinTypes.userTemplate; break;
+                case "бюллетень1Простой": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1; break;
+                case "бюллетень2СВариантамиРешений": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin2; break;
+                case "бюллетеньПоОпределениюКоличСоставаКомитетаКредиторов": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin3; break;
+                case "бюллетеньОбИзбранииЧленовКомитетаКредиторов": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin4; break;
+                case "бюллетеньОСписанииДебиторскойЗадолженности": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9; break;
+                case "бюллетень1ПростойЗастройщик": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinBuilder; break;
+                case "бюллетеньПоДопВопросам": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8; break;
+                case "бюллетеньПоВключениюДопВопроса": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5; break;
+                case "пользовательскийБюллетень": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinUser; break;
             }
 
             return ressult;

@@ -227,25 +227,25 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             switch (agendaType)
             {
                 case "бюллетень1Простой":
-                    return BulletinTypes.Simple;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1;
                 case "бюллетень2СВариантамиРешений":
-                    return BulletinTypes.WithVariants;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin2;
                 case "бюллетеньПоОпределениюКоличСоставаКомитетаКредиторов":
-                    return BulletinTypes.CommitteeComposition;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin3;
                 case "бюллетеньОбИзбранииЧленовКомитетаКредиторов":
-                    return BulletinTypes.CommitteeMember;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin4;
                 case "бюллетеньОСписанииДебиторскойЗадолженности":
-                    return BulletinTypes.AccountsReceivable;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9;
                 case "бюллетень1ПростойЗастройщик":
-                    return BulletinTypes.SimpleDeveloper;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinBuilder;
                 case "бюллетеньПоДопВопросам":
-                    return BulletinTypes.BullAdditionalWithVariants;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5;
                 case "бюллетеньПоВключениюДопВопроса":
-                    return BulletinTypes.AddQuestionForInclusion;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8;
                 case "пользовательскийБюллетень":
-                    return BulletinTypes.UserBulletin;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinUser;
                 default:
-                    return BulletinTypes.Simple;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1;
             }
         }
 
