@@ -2259,7 +2259,7 @@ namespace OBVEVO.Model.Assembly
                     BO.AssemblyBO.AgendaItem finalItem = new BO.AssemblyBO.AgendaItem();
                     // Request questions always use the ballot for including an additional question
                     // and are always marked as on the agenda.
-                    finalItem.BulletinType = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8;
+                    finalItem.BulletinType = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9;
                     finalItem.Title = item.названиеВопроса;
                     finalItem.InAgenda = true;
                     finalItem.IsWithSecuredCreditorVotes = item.учетГолосовЗалогКредиторов;
@@ -2433,16 +2433,16 @@ namespace OBVEVO.Model.Assembly
                     typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin4;
                     break;
                 case "бюллетеньОСписанииДебиторскойЗадолженности":
-                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5;
                     break;
                 case "бюллетень1ПростойЗастройщик":
                     typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinBuilder;
                     break;
                 case "бюллетеньПоДопВопросам":
-                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8;
                     break;
                 case "бюллетеньПоВключениюДопВопроса":
-                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8;
+                    typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9;
                     break;
                 case "пользовательскийБюллетень":
                     typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinUser;

@@ -2498,7 +2498,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                     // Suggestions are always treated as included in the agenda and always get this
                     // bulletin type, whatever their own settings.
-                    item.BulletinType = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5;
+                    item.BulletinType = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8;
                     item.Title = si.названиеВопроса;
                     item.InAgenda = true;
                     item.IsWithSecuredCreditorVotes = si.учетГолосовЗалогКредиторов;
@@ -2686,10 +2686,10 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 case "бюллетень2СВариантамиРешений": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin2; break;
                 case "бюллетеньПоОпределениюКоличСоставаКомитетаКредиторов": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin3; break;
                 case "бюллетеньОбИзбранииЧленовКомитетаКредиторов": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin4; break;
-                case "бюллетеньОСписанииДебиторскойЗадолженности": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9; break;
+                case "бюллетеньОСписанииДебиторскойЗадолженности": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5; break;
                 case "бюллетень1ПростойЗастройщик": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinBuilder; break;
-                case "бюллетеньПоДопВопросам": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8; break;
-                case "бюллетеньПоВключениюДопВопроса": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5; break;
+                case "бюллетеньПоДопВопросам": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9; break;
+                case "бюллетеньПоВключениюДопВопроса": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8; break;
                 case "пользовательскийБюллетень": ressult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinUser; break;
             }
 

@@ -235,13 +235,13 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                 case "бюллетеньОбИзбранииЧленовКомитетаКредиторов":
                     return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin4;
                 case "бюллетеньОСписанииДебиторскойЗадолженности":
-                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9;
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5;
                 case "бюллетень1ПростойЗастройщик":
                     return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinBuilder;
                 case "бюллетеньПоДопВопросам":
-                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin5;
-                case "бюллетеньПоВключениюДопВопроса":
                     return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8;
+                case "бюллетеньПоВключениюДопВопроса":
+                    return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin9;
                 case "пользовательскийБюллетень":
                     return OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinUser;
                 default:
