@@ -2109,7 +2109,7 @@ namespace OBVEVO.Model.Assembly
                     .AppendChild(xdom.CreateCDataSection(agendaRow.принятоеРешение.Replace("]]>", "]] >")));
                 ndItem.AppendChild(xdom.CreateElement("DecisionToVote")).InnerText = agendaRow.формулировкаРешения;
                 ndItem.AppendChild(xdom.CreateElement("InAgenda")).InnerText = agendaRow.включенВповестку.ToString();
-                ndItem.AppendChild(xdom.CreateElement("BulletinType")).InnerText = DBCommon.BulletinCode(agendaRow.типБюллетеня);
+                ndItem.AppendChild(xdom.CreateElement("BulletinType")).InnerText = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypesHelper.BulletinCode(agendaRow.типБюллетеня);
                 ndItem.AppendChild(xdom.CreateElement("Number")).InnerText = (agendaRow.номерВсписке != "" && agendaRow.номерВсписке != null) ? agendaRow.номерВсписке : count.ToString();
                 XmlNode ndVariants = ndItem.AppendChild(xdom.CreateElement("Variants"));
 
@@ -2147,7 +2147,7 @@ namespace OBVEVO.Model.Assembly
                 ndItem.AppendChild(xdom.CreateElement("Decision")).AppendChild(xdom.CreateCDataSection(newAgendaRow.принятоеРешение.Replace("]]>", "]] >")));
                 ndItem.AppendChild(xdom.CreateElement("DecisionToVote")).InnerText = newAgendaRow.формулировкаРешения;
                 ndItem.AppendChild(xdom.CreateElement("InAgenda")).InnerText = "True";
-                ndItem.AppendChild(xdom.CreateElement("BulletinType")).InnerText = DBCommon.BulletinCode(DBCommon.BulletinTypes.YesNoAbsentRequest);
+                ndItem.AppendChild(xdom.CreateElement("BulletinType")).InnerText = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypesHelper.BulletinCode(DBCommon.BulletinTypes.YesNoAbsentRequest);
                 ndItem.AppendChild(xdom.CreateElement("Number")).InnerText = (newAgendaRow.номерВсписке != "" && newAgendaRow.номерВсписке != null) ? newAgendaRow.номерВсписке : count.ToString();
                 ndItem.AppendChild(xdom.CreateElement("Variants"));
                 ndItem.AppendChild(xdom.CreateElement("IsPresentCalcPercent")).InnerText =
@@ -2168,7 +2168,7 @@ namespace OBVEVO.Model.Assembly
                 ndItem.AppendChild(xdom.CreateElement("InAgenda")).InnerText =
                     additionalRow.включенВповестку.ToString();
                 ndItem.AppendChild(xdom.CreateElement("BulletinType")).InnerText =
-                    DBCommon.BulletinCode(additionalRow.типБюллетеня);
+                    OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypesHelper.BulletinCode(additionalRow.типБюллетеня);
                 // Additional items are numbered among included questions only, with a suffix that
                 // reads "No. N additional". An excluded item gets the number the next included one
                 // will use.

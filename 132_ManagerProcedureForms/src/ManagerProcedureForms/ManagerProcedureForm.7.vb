@@ -564,7 +564,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
             lstAppeals.Items.Clear()
 
             ' Article and consideration date are shown only for non-physical procedures.
-            Dim isInbAm As Boolean = Not DBCommon.IsPhysical(ProcedureId)
+            Dim isInbAm As Boolean = Not DBCommon.ProcedureForPhysical(ProcedureId)
 
             For Each appeal As AppealItem In _appealItems
                 Dim appealName As String = String.Empty

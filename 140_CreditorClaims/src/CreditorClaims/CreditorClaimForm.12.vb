@@ -46,7 +46,7 @@ Partial Public Class CreditorClaimForm
             End If
             'Недвижимость
             If parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Realty).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Estate).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.ResidentialHouse).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Premises).ToString Then
-                Dim emp As String = DBCommon.GetGuid(DBCommon.SystemItemGroups.NoGroup).ToString
+                Dim emp As String = DBCommon.GetGuid(DBCommon.SystemItemGroups.None).ToString
                 ' The inventory number is always the first part, so it needs no separator.
                 If Not row.Isinventory_numberNull Then description = description & "Инв. № " & row.inventory_number
                 If Not row.IsjsonNull Then

@@ -503,7 +503,7 @@ Namespace CreditorClaims
             ' True for procedures that are not physical. Only then are the article and review date
             ' shown.
             Dim IsPhysDebtAppeal As Boolean =
-                Not DBCommon.IsPhysical(Me.ProcedureId)
+                Not DBCommon.ProcedureForPhysical(Me.ProcedureId)
             For Each rcpt As AppealItem In _appeals
                 Dim newrow As String = String.Empty
                 If Not String.IsNullOrEmpty(rcpt.СведенияОЗаявителе) Then

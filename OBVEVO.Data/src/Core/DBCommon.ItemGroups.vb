@@ -8,6 +8,8 @@ Partial Module DBCommon
 
     ''' <summary>System groups of the estate of an organisation (and the citizen's groups 22-28 seen from it).</summary>
     Public Enum SystemItemGroups
+        ''' <summary>No system group: a user group (GetItemGroup).</summary>
+        None = 0
         <CodeAndDescription("ShowAll", "ShowAll"), EnumGuid("{00000001-0000-0000-0000-000000000000}")>
         ShowAll = 1
         <CodeAndDescription("Buildings", "Здания"), EnumGuid("{00000002-0000-0000-0000-000000000000}")>

@@ -1097,8 +1097,8 @@ namespace OBVEVO.DataExchange
 
                     SendLogMessage(string.Format("{0} {1}", ToRomanNumber(processCounter), "Проверка объявлений ЕФРСБ о завершении процедуры"));
                     // Procedure-end messages are checked only for procedures of individuals, as
-                    // decided by DBCommon.IsPhysical.
-                    EfrsbMessageSync.ApplyProcedureEndMessages(_procedureList.Where(procInfo => DBCommon.IsPhysical(procInfo.ProcedureId)).ToList(), ThrowIfTransferCancelled, SendLogMessage, SendError);
+                    // decided by DBCommon.ProcedureForPhysical.
+                    EfrsbMessageSync.ApplyProcedureEndMessages(_procedureList.Where(procInfo => DBCommon.ProcedureForPhysical(procInfo.ProcedureId)).ToList(), ThrowIfTransferCancelled, SendLogMessage, SendError);
                     SendLogMessage("Завершили проверку объявлений ЕФРСБ о завершении процедуры");
                     SendLogMessage(line);
                     processCounter++;                    

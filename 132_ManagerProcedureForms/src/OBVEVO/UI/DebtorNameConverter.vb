@@ -19,7 +19,7 @@ Class DebtorNameConverter
             ' Placeholder items show their DebtorName unchanged.
             If IsServiceProcedureItem(value) Then
                 Return item.DebtorName
-            ElseIf DBCommon.IsPhysical(item.ProcedureID) Then
+            ElseIf DBCommon.ProcedureForPhysical(item.ProcedureID) Then
                 Dim last_name As String = item.Lastname
 
                 ' Lastname may be Nothing; it is treated as empty so Trim and StartsWith do not

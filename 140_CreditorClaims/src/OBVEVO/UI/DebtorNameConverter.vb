@@ -16,7 +16,7 @@ Friend Class DebtorNameConverter
             If IsServiceProcedureItem(value) Then
                 Return procItem.DebtorName
             Else
-                If DBCommon.IsPhysical(procItem.ProcedureID) Then
+                If DBCommon.ProcedureForPhysical(procItem.ProcedureID) Then
                     Dim lastname = procItem.Lastname
                     If lastname Is Nothing Then lastname = String.Empty
                     lastname = lastname.Trim()

@@ -67,7 +67,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             // user subgroup, so it is looked up to find its system parent type and its own name.
             SystemItemGroups currentType = DBCommon.GetItemGroup(itemRow.group_id);
             string currentGroupDescript = string.Empty;
-            if (currentType == SystemItemGroups.NONE)
+            if (currentType == SystemItemGroups.None)
             {
                 ItemGroupDS groupInfo = ItemGroupBO.GetById(itemRow.group_id);
                 // If the subgroup row is not found, the type stays NONE and the description falls
@@ -270,7 +270,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             // once for each row.
             SystemItemGroups currentType = DBCommon.GetItemGroup(itemRow.group_id);
             string currentGroupDescript = string.Empty;
-            if (currentType == SystemItemGroups.NONE)
+            if (currentType == SystemItemGroups.None)
             {
                 ItemGroupDS groupInfo = ItemGroupBO.GetById(itemRow.group_id);
                 if (groupInfo.ItemGroup.Any())
@@ -286,7 +286,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
 
             SystemItemGroups oldType = DBCommon.GetItemGroup(oldItemRow.group_id);
             string oldGroupDescript = string.Empty;
-            if (oldType == SystemItemGroups.NONE)
+            if (oldType == SystemItemGroups.None)
             {
                 ItemGroupDS groupInfo = ItemGroupBO.GetById(oldItemRow.group_id);
                 if (groupInfo.ItemGroup.Any())

@@ -242,7 +242,7 @@ namespace GARTARO.Data.CS.FA.Controllers
 
             DBCommon.SystemItemGroups itemGroup = DBCommon.GetItemGroup(row.group_id);
             // Если группа не найдена среди системных смотрим наверх по дереву.
-            if (itemGroup == DBCommon.SystemItemGroups.Null)
+            if (itemGroup == DBCommon.SystemItemGroups.None)
             {
                 // Only one level is walked up. If the parent is not a system group either, the
                 // item stays Null and counts as 0.
@@ -255,7 +255,7 @@ namespace GARTARO.Data.CS.FA.Controllers
 
             switch (itemGroup)
             {
-                case DBCommon.SystemItemGroups.Null:
+                case DBCommon.SystemItemGroups.None:
                 case DBCommon.SystemItemGroups.CargoDDS:
                 case DBCommon.SystemItemGroups.InvestmensPropertyDDS:
                     // Данные объекты не учитываются при финансовом анализе
