@@ -8,6 +8,12 @@ Public Class DBCommonTests
         Assert.Equal(New Guid("00000001-0000-0000-0000-000000000000"), DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation))
         Assert.Equal(New Guid("0000000B-0000-0000-0000-000000000000"), DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
         Assert.Equal(DBCommon.ManagerProcedureType.DebtRestructuring, DBCommon.GetProcedureType(New Guid("00000009-0000-0000-0000-000000000000")))
+        ' A member whose row id differs from its value carries it in EnumGuid.
+        Dim immovable = New Guid("00000016-0000-0000-0000-000000000000")
+        Assert.Equal(immovable, DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty))
+        Assert.Equal(DBCommon.SystemPersonalItemGroups.ImmovableProperty, DBCommon.GetPersonalItemGroup(immovable))
+        Assert.Equal(DBCommon.SystemItemGroups.DeptorsDebt, DBCommon.GetItemGroup(New Guid("0000000F-0000-0000-0000-000000000000")))
+        Assert.Equal(DBCommon.SystemItemGroups.None, DBCommon.GetItemGroup(Guid.NewGuid()))
     End Sub
 
     <Fact>

@@ -110,6 +110,9 @@ Public Class DatabaseTests
 
         Assert.Equal(DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.GetProcedureType(custom))
         Assert.True(DBCommon.ProcedureForPhysical(custom))
+        Assert.True(DBCommon.CheckProcedureType(custom, DBCommon.ManagerProcedureType.PropertyRealization))
+        Assert.True(DBCommon.IsUserProcedureType(custom))
+        Assert.False(DBCommon.IsUserProcedureType(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)))
         Assert.False(DBCommon.ProcedureForPhysical(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)))
     End Sub
 
