@@ -82,7 +82,8 @@ Public MustInherit Class TableAdapterBase
     ''' <summary>
     ''' Writes the table's changes to the database table: added rows are inserted, changed rows
     ''' updated and deleted rows deleted, each found by its original key. Only the columns the
-    ''' database table has are written. The written rows are accepted.
+    ''' database table has are written, and an added row's empty ones not at all. The written rows
+    ''' are accepted.
     ''' </summary>
     Public Function Update(ByVal table As DataTable) As Integer
         Dim columns As New List(Of DataColumn)
@@ -94,10 +95,12 @@ Public MustInherit Class TableAdapterBase
         For Each row As DataRow In table.Select(Nothing, Nothing, DataViewRowState.Deleted Or DataViewRowState.ModifiedCurrent Or DataViewRowState.Added)
             Select Case row.RowState
                 Case DataRowState.Added
+                    ' Empty columns are left out, so that the table's defaults apply to them.
+                    Dim given As List(Of DataColumn) = columns.Where(Function(c) Not row.IsNull(c)).ToList()
                     count += Execute(String.Format("INSERT INTO {0} ({1}) VALUES ({2})", _dbTable,
-                        String.Join(", ", columns.Select(Function(c) c.ColumnName)),
-                        String.Join(", ", columns.Select(Function(c, i) "@p" & i))),
-                        columns.Select(Function(c) row(c)).ToArray())
+                        String.Join(", ", given.Select(Function(c) c.ColumnName)),
+                        String.Join(", ", given.Select(Function(c, i) "@p" & i))),
+                        given.Select(Function(c) row(c)).ToArray())
                 Case DataRowState.Modified
                     Dim values As List(Of Object) = columns.Select(Function(c) row(c)).ToList()
                     Dim sets As String = String.Join(", ", columns.Select(Function(c, i) c.ColumnName & " = @p" & i))

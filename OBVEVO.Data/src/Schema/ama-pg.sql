@@ -52,11 +52,72 @@ INSERT INTO ContactType (type_id, name) VALUES
     ('00000008-0000-0000-0000-000000000000', 'Уполномоченный орган'),
     ('00000009-0000-0000-0000-000000000000', 'СРО');
 
+-- ===== Contacts (read by the duplicate-contact tool 034 through SELRERA) =====================
+-- The contact book and the lists the duplicate search loads with it. Columns as SELRERA.DAL
+-- maps them (ContactDbModel, CategoryDbModel, UserListDbModel).
+CREATE TABLE Contact (
+    contact_id         uuid PRIMARY KEY,
+    type_id            uuid REFERENCES ContactType (type_id),
+    firstname          varchar(255),
+    lastname           varchar(255),
+    middlename         varchar(255),
+    sex                boolean NOT NULL DEFAULT false,
+    post_index         varchar(20),
+    region1            varchar(255),
+    city               varchar(255),
+    a_address          text,
+    phone_code         varchar(20),
+    phone              varchar(100),
+    celphone           varchar(100),
+    fax                varchar(100),
+    description        text,
+    inn                varchar(12),
+    kpp                varchar(9),
+    bank_name          varchar(255),
+    bank_bik           varchar(20),
+    bank_korrschet     varchar(30),
+    bank_schet         varchar(30),
+    isAccredited       boolean NOT NULL DEFAULT false,
+    ogrn               varchar(15),
+    author             uuid,
+    bank_branch_name   varchar(255),
+    bank_licschet      varchar(30),
+    bank_is_structured boolean NOT NULL DEFAULT false,
+    bank_requisites    text,
+    sync_id            uuid,
+    post_index2        varchar(20),
+    region2            varchar(255),
+    city2              varchar(255),
+    a_address2         text,
+    email              varchar(255),
+    passport_id        uuid,
+    passport_series    varchar(20),
+    passport_number    varchar(20),
+    passport_given     text,
+    account_contact_id uuid,
+    director           varchar(255),
+    shortname          varchar(255)
+);
+
+-- Categories of persons' identity documents and accounts (Contact.passport_id points here).
+CREATE TABLE AccountCategory (
+    category_id   uuid PRIMARY KEY,
+    category_name varchar(255),
+    category_type varchar(50)
+);
+
+-- Users of the program; the first one authors merged contacts that have no author.
+CREATE TABLE UserList (
+    user_id uuid PRIMARY KEY,
+    sync_id uuid
+);
+
 -- ===== DataSets and TableAdapters =====================================================
 -- The tables behind the typed DataSets (DataSets/<family>/*.xsd), one section per family: the
 -- columns the DataSets' callers use, in plain types (uuid for Guid columns). The names a Fill
 -- takes from other tables (p_name, ContactTypeName …) and the columns starting with "_" that
--- the code computes are not columns of the tables. ContactType gets the kind flags of its rows.
+-- the code computes are not columns of the tables. Tables an earlier section creates get the
+-- missing columns; ContactType gets the kind flags of its rows.
 -- ===== DataSet family: Account ===============================================================
 CREATE TABLE AccountTransaction (
     transaction_id uuid NOT NULL,
@@ -104,14 +165,9 @@ CREATE TABLE Account (
     undistributed text,
     PRIMARY KEY (account_id)
 );
-CREATE TABLE AccountCategory (
-    category_id uuid NOT NULL,
-    category_name text,
-    name text,
-    name_income text,
-    name_read text,
-    PRIMARY KEY (category_id)
-);
+ALTER TABLE AccountCategory ADD COLUMN name text;
+ALTER TABLE AccountCategory ADD COLUMN name_income text;
+ALTER TABLE AccountCategory ADD COLUMN name_read text;
 CREATE TABLE Budget (
     budget_id uuid NOT NULL,
     date_composition timestamp,
@@ -268,59 +324,15 @@ CREATE TABLE Building (
     province text,
     PRIMARY KEY (building_id)
 );
-CREATE TABLE Contact (
-    contact_id uuid NOT NULL,
-    a_address text,
-    a_address2 text,
-    account_contact_id uuid,
-    attach boolean,
-    author uuid,
-    bank uuid,
-    bank_bik text,
-    bank_branch_name text,
-    bank_is_structured boolean,
-    bank_korrschet text,
-    bank_licschet text,
-    bank_name text,
-    bank_requisites text,
-    bank_schet text,
-    celphone text,
-    city text,
-    city2 text,
-    country text,
-    country2 text,
-    date_birth timestamp,
-    description text,
-    director text,
-    email text,
-    fax text,
-    firstname text,
-    fulladdress text,
-    id_region integer,
-    id_region_postal integer,
-    inn text,
-    isAccredited boolean,
-    kpp text,
-    lastname text,
-    main_bank_id uuid,
-    middlename text,
-    ogrn text,
-    passport_given text,
-    passport_id uuid,
-    passport_number text,
-    passport_series text,
-    phone text,
-    phone_code text,
-    post_index text,
-    post_index2 text,
-    region1 text,
-    region2 text,
-    sex boolean,
-    shortname text,
-    sync_id uuid,
-    type_id uuid,
-    PRIMARY KEY (contact_id)
-);
+ALTER TABLE Contact ADD COLUMN attach boolean;
+ALTER TABLE Contact ADD COLUMN bank uuid;
+ALTER TABLE Contact ADD COLUMN country text;
+ALTER TABLE Contact ADD COLUMN country2 text;
+ALTER TABLE Contact ADD COLUMN date_birth timestamp;
+ALTER TABLE Contact ADD COLUMN fulladdress text;
+ALTER TABLE Contact ADD COLUMN id_region integer;
+ALTER TABLE Contact ADD COLUMN id_region_postal integer;
+ALTER TABLE Contact ADD COLUMN main_bank_id uuid;
 ALTER TABLE ContactType ADD COLUMN bank boolean;
 ALTER TABLE ContactType ADD COLUMN commissioner boolean;
 ALTER TABLE ContactType ADD COLUMN company boolean;
@@ -1273,24 +1285,20 @@ CREATE TABLE Logs (
     manproc_id uuid,
     name_section text
 );
-CREATE TABLE UserList (
-    user_id uuid NOT NULL,
-    accesslevel integer,
-    account_summary_settings text,
-    data_exchange_finish text,
-    data_exchange_settings text,
-    email text,
-    fullname text,
-    login text,
-    manager_id uuid,
-    notify_about_task text,
-    open_create_form_claim_cur boolean,
-    password text,
-    position text,
-    scheduller_options text,
-    settings_auto_exclude_living_wage smallint,
-    PRIMARY KEY (user_id)
-);
+ALTER TABLE UserList ADD COLUMN accesslevel integer;
+ALTER TABLE UserList ADD COLUMN account_summary_settings text;
+ALTER TABLE UserList ADD COLUMN data_exchange_finish text;
+ALTER TABLE UserList ADD COLUMN data_exchange_settings text;
+ALTER TABLE UserList ADD COLUMN email text;
+ALTER TABLE UserList ADD COLUMN fullname text;
+ALTER TABLE UserList ADD COLUMN login text;
+ALTER TABLE UserList ADD COLUMN manager_id uuid;
+ALTER TABLE UserList ADD COLUMN notify_about_task text;
+ALTER TABLE UserList ADD COLUMN open_create_form_claim_cur boolean;
+ALTER TABLE UserList ADD COLUMN password text;
+ALTER TABLE UserList ADD COLUMN position text;
+ALTER TABLE UserList ADD COLUMN scheduller_options text;
+ALTER TABLE UserList ADD COLUMN settings_auto_exclude_living_wage smallint;
 
 -- ===== DataSet family: ManagerProcedure ======================================================
 CREATE TABLE ManagerProcedure (
