@@ -1,5 +1,4 @@
 using valvinia.mod.obledor.bind_gartaro;
-using gartaro.mod.seed;
 using qualavik.obledor.Model;
 using System.IO;
 using System.Reflection;

@@ -1,5 +1,4 @@
 using valvinia.mod.obledor.bind_gartaro;
-using gartaro.mod.seed;
 using qualavik.obledor.Documents;
 using qualavik.obledor.Helpers;
 using qualavik.obledor.Model;
@@ -156,7 +155,7 @@ namespace qualavik.obledor.Forms
                       var procedure = FromBuilder.OpenFormDialog(new ProcedureAppModel(), _amaBridge, View as System.Windows.Forms.IWin32Window);
                       if (procedure != null)
                       {
-                          _amaBridge.Отправить_метку_статистики(МеткиСтатистики.Добавить_процедуру);
+                          _amaBridge.Отправить_метку_статистики(МеткиСтатистики.Добавили_должника_в_заявку);
                           // The dialog result is filled with current procedure data before it is
                           // added and its id is marked as selected.
                           ProcedureAppMapper.Fill(procedure, _amaBridge.Получить_актуальные_данные_процедуры(procedure.ManprocId));
@@ -202,7 +201,7 @@ namespace qualavik.obledor.Forms
         {
             // The statistics mark is sent right away, before the task runs, so it is sent even
             // when creating the application fails.
-            _amaBridge.Отправить_метку_статистики(МеткиСтатистики.Подать_заявку);
+            _amaBridge.Отправить_метку_статистики(МеткиСтатистики.Отправить_в_банк);
             return GetHandledTask(
             () =>
             {
@@ -287,7 +286,7 @@ namespace qualavik.obledor.Forms
                 model.ApplicationPath = docFile;
 
                 Model = model;
-                _amaBridge.Отправить_метку_статистики(МеткиСтатистики.Сохранить_заявку);
+                _amaBridge.Отправить_метку_статистики(МеткиСтатистики.Сформировали_заявку);
             }
         }
     }

@@ -10,7 +10,7 @@ namespace qualavik.obledor.Helpers
     /// <summary>
     /// Хелпер для обработки изображений
     /// </summary>
-    internal class ImageHelper
+    internal static class ImageHelper
     {
         private static ILog _log = LogManager.GetLogger("ImageHelper");
 
@@ -19,7 +19,7 @@ namespace qualavik.obledor.Helpers
         /// </summary>
         /// <param name="imageBytes">Данные изображения</param>
         /// <returns>Строка для вставки изображения на печатную форму</returns>
-        internal static string PrepareAsBase64(byte[] imageBytes)
+        internal static string PrepareAsBase64(this byte[] imageBytes)
         {
             try
             {

@@ -17,5 +17,6 @@ namespace qualavik.obledor.seed
         public string ИНН { get; set; }
         public Адрес Адрес { get; set; }
         public ПаспортныеДанные Паспорт { get; set; }
+        public string ПутьСканПаспорта { get; set; }
     }
 }

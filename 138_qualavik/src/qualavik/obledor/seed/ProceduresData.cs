@@ -6,12 +6,12 @@ namespace qualavik.obledor.seed
     public class РеквизитыПроцедуры
     {
         /// <summary>
-        /// The three gartaro ids link this procedure to its administrator and debtor records in
+        /// The three ama ids link this procedure to its administrator and debtor records in
         /// the host software.
         /// </summary>
-        public string gartaro_Id { get; set; }
-        public string gartaro_managerId { get; set; }
-        public string gartaro_debtorId { get; set; }
+        public string ama_Id { get; set; }
+        public string ama_managerId { get; set; }
+        public string ama_debtorId { get; set; }
         /// <summary>
         /// Конкурсное Производство (КП) или Реализация Имущества (РИ)
         /// </summary>

@@ -1,0 +1,77 @@
+using qualavik.obledor.Core.Forms;
+using qualavik.obledor.Forms;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.Windows.Forms;
+
+namespace qualavik.obledor.Forms
+{
+    /// <summary>
+    /// Dialog hosting the web page for the application to open special accounts.
+    /// </summary>
+    public class FormSpecialAccoutApp : WebView2Form
+    {
+        /// <summary>
+        /// Parameterless constructor for the designer only; it has no bridge object.
+        /// </summary>
+        protected FormSpecialAccoutApp()
+        {
+            InitializeComponent();
+        }
+
+        /// <summary>
+        /// The bridge object and page path go to the base form, which binds them to the web view.
+        /// </summary>
+        internal FormSpecialAccoutApp(SpecialAccountAppExternal external, string webFormPath)
+            : base(external, webFormPath)
+        {
+            InitializeComponent();
+        }
+
+        /// <summary>
+        ///  Required designer variable.
+        /// </summary>
+        private System.ComponentModel.IContainer components = null;
+
+        /// <summary>
+        ///  Clean up any resources being used.
+        /// </summary>
+        /// <param name="disposing">true if managed resources should be disposed; otherwise, false.</param>
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing && (components != null))
+            {
+                components.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+
+        #region Windows Form Designer generated code
+
+        /// <summary>
+        ///  Required method for Designer support - do not modify
+        ///  the contents of this method with the code editor.
+        /// </summary>
+        private void InitializeComponent()
+        {
+            this.SuspendLayout();
+            // 
+            // FormSpecialAccoutApp
+            // 
+            this.AutoScaleDimensions = new System.Drawing.SizeF(96F, 96F);
+            this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi;
+            this.ClientSize = new System.Drawing.Size(900, 600);
+            this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.Sizable;
+            this.MaximizeBox = false;
+            this.MinimizeBox = false;
+            this.Name = "FormSpecialAccoutApp";
+            this.ShowIcon = false;
+            this.ShowInTaskbar = false;
+            this.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent;
+            this.Text = "Заявка на открытие специальных счетов";
+            this.ResumeLayout(false);
+        }
+
+        #endregion
+    }
+}
