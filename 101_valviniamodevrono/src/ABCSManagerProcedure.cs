@@ -7,7 +7,7 @@ namespace valvinia.mod.evrono {
     /// Guid.Empty when never set.
     /// </summary>
     [System.Serializable]
-    public class ABCSManagerProcedure {
+    public class EVRONOManagerProcedure {
         public Guid manager_id {
             get; set;
         }

@@ -74,7 +74,7 @@ namespace CAdES
 				));
 			}
 
-			return new Attribute(PkcsObjectIdentifiers.IdAAEtsCertificateRefs, new DerSet(new DerSequence(certsVector)));
+			return new Attribute(PkcsObjectIdentifiers.IdAAEtsCertificateRefs, new DerSet((Asn1Encodable)new DerSequence(certsVector)));
 		}
 
 		/// <summary>
@@ -109,7 +109,7 @@ namespace CAdES
 
 			return new Attribute(
 				PkcsObjectIdentifiers.IdAAEtsRevocationRefs,
-				new DerSet(new DerSequence(vector))
+				new DerSet((Asn1Encodable)new DerSequence(vector))
 			);
 		}
 
@@ -239,10 +239,10 @@ namespace CAdES
 			// The CRL part gets tag 0 and the OCSP part gets tag 1. When there are neither, the
 			// result is an empty sequence.
 			if (crlRefVector.Count > 0)
-				vector.Add(new DerTaggedObject(true, 0, new DerSequence(new DerSequence(crlRefVector))));
+				vector.Add(new DerTaggedObject(true, 0, new DerSequence((Asn1Encodable)new DerSequence(crlRefVector))));
 
 			if (ocspRefVector.Count > 0)
-				vector.Add(new DerTaggedObject(true, 1, new DerSequence(new DerSequence(ocspRefVector))));
+				vector.Add(new DerTaggedObject(true, 1, new DerSequence((Asn1Encodable)new DerSequence(ocspRefVector))));
 
 			return new DerSequence(vector);
 		}

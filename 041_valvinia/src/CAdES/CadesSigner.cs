@@ -7,6 +7,9 @@ using Org.BouncyCastle.Asn1.Ess;
 using Org.BouncyCastle.Asn1.Pkcs;
 using Org.BouncyCastle.Asn1.X509;
 using Org.BouncyCastle.X509;
+using SignerInfo = Org.BouncyCastle.Asn1.Cms.SignerInfo;
+using SignedData = Org.BouncyCastle.Asn1.Cms.SignedData;
+using ContentInfo = Org.BouncyCastle.Asn1.Cms.ContentInfo;
 
 namespace CAdES
 {

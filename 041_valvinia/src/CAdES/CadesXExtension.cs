@@ -87,7 +87,7 @@ namespace CAdES
 
 			return new Attribute(
 				new DerObjectIdentifier("1.2.840.113549.1.9.16.2.23"),
-				new DerSet(new DerSequence(certsVector))
+				new DerSet((Asn1Encodable)new DerSequence(certsVector))
 			);
 		}
 
@@ -126,7 +126,7 @@ namespace CAdES
 
 			return new Attribute(
 				new DerObjectIdentifier("1.2.840.113549.1.9.16.2.24"),
-				new DerSet(new DerSequence(vector))
+				new DerSet((Asn1Encodable)new DerSequence(vector))
 			);
 		}
 	}

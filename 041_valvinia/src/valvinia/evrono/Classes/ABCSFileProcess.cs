@@ -12,11 +12,13 @@ using System.Xml.Serialization;
 using valvinia.evrono.Models;
 using log4net;
 using System.Collections.Generic;
+using System.Linq;
+using valvinia.evrono.Classes.Services;
 using valvinia.evrono;
 
 namespace valvinia.evrono.Classes
 {
-    public class ABCSFileProcess 
+    public class EVRONOFileProcess 
     {
         private static readonly ILog _log = LogManager.GetLogger(typeof(EVRONO));
 
@@ -24,7 +26,7 @@ namespace valvinia.evrono.Classes
 
         private List<string> Messages = new List<string>();
 
-        public ABCSFileProcess(IMethod Связь_с_LORDATEC)
+        public EVRONOFileProcess(IMethod Связь_с_LORDATEC)
         {
             this.Связь_с_LORDATEC = Связь_с_LORDATEC;
 
@@ -34,12 +36,14 @@ namespace valvinia.evrono.Classes
         private void SendMessage(string msg)
         {
             Messages.Add("msg:" + msg);
+            MessageAdded?.Invoke("msg:" + msg);
             _log.Debug("Msg: " + msg);
         }
 
         private void SendError(string err)
         {
             Messages.Add("err:" + err);
+            MessageAdded?.Invoke("err:" + err);
             _log.Debug("Err: " + err);
         }
 
@@ -51,6 +55,32 @@ namespace valvinia.evrono.Classes
         //Процесс обработки входящей почты
         public List<string> StartProcess()
         {
+            IsRunning = true;
+            try { return Process(); }
+            finally { IsRunning = false; }
+        }
+
+        /// <summary>
+        /// A run is going on (the page's mail process and the host's data process share the
+        /// exchange folders, so one runs at a time).
+        /// </summary>
+        public static bool IsRunning { get; private set; }
+
+        /// <summary>
+        /// Called with each message line as it is added (from the worker thread of the run).
+        /// </summary>
+        public Action<string> MessageAdded { get; set; }
+
+        /// <summary>
+        /// Sign requests for this practitioner's letters waiting in the incoming folder.
+        /// </summary>
+        public List<SignRequestItem> GetPendingSignRequests()
+        {
+            return ManagerPackageScanner.ТолькоЭтогоПау(Связь_с_LORDATEC, ManagerPackageScanner.ScanForSign());
+        }
+
+        private List<string> Process()
+        {
             SendMessage("ABCS проверка входящих документов");
 
             Folder.SetRootDirectory(Связь_с_LORDATEC.GetFileStorage());
@@ -60,6 +90,8 @@ namespace valvinia.evrono.Classes
 
             //Выбор всех каталогов входящих пакетов
             var PackageList = Folder.GetAllDirectories(Folder.GetInDirectory(), false);
+
+            var signRequests = ManagerPackageScanner.ScanForSign();
 
             //Счетчик пакетов на обработку
             int PackageCount = 0;
@@ -73,6 +105,10 @@ namespace valvinia.evrono.Classes
                 
                 string task = new DirectoryInfo(package).Name;
 
+                // a sign request waits in the folder for signing; it is no letter to load
+                if (signRequests.Any(r => string.Equals(Folder.SignRequestPackage(r.guid_ticket), task, StringComparison.OrdinalIgnoreCase)))
+                    continue;
+
                 SendMessage("Проверяем пакет данных: '" + task + "'");
 
                 bool ToDelete = false;
@@ -82,7 +118,7 @@ namespace valvinia.evrono.Classes
                     //Конец обработки, перемещение файлов в обработанные
                     try
                     {
-                        Folder.SafeCopyFolder(package, Path.Combine(Folder.GetInDoneDirectory(), task), true);
+                        Folder.SafeCopyFolder(package, Path.Combine(Folder.GetInDoneDirectory(), task));
                         PackageProcessed++;
                         ToDelete = true;
 
@@ -99,7 +135,7 @@ namespace valvinia.evrono.Classes
                     //Конец обработки, перемещение файлов в Err
                     try
                     {
-                        Folder.SafeCopyFolder(package, Path.Combine(Folder.GetInErrDirectory(), task), true);
+                        Folder.SafeCopyFolder(package, Path.Combine(Folder.GetInErrDirectory(), task));
                         ToDelete = true;
 
                     }
@@ -217,14 +253,14 @@ namespace valvinia.evrono.Classes
             if (item == null)
                 return false;
 
-            List<ABCSManagerProcedure> procedureItem = Связь_с_LORDATEC.ПоискПроцедуры(item.ReceiverINN, item.DebtorINN, item.Procedure);
+            List<EVRONOManagerProcedure> procedureItem = Связь_с_LORDATEC.ПоискПроцедуры(item.ReceiverINN, item.DebtorINN, item.Procedure);
             if (procedureItem == null)
                 return false;
 
             if (procedureItem.Count == 0)
                 return false;
 
-            foreach (ABCSManagerProcedure proc in procedureItem)
+            foreach (EVRONOManagerProcedure proc in procedureItem)
             {
                 if (!Directory.Exists(proc.FileStorageInBox))
                 {
@@ -244,7 +280,7 @@ namespace valvinia.evrono.Classes
                         Directory.CreateDirectory(destFolder);
                     }
                     
-                    Folder.SafeCopyFolder(fullFilePath, destFolder, true);
+                    Folder.SafeCopyFolder(fullFilePath, destFolder);
 
                     Связь_с_LORDATEC.ДобавитьВходящуюПочту(fileName, proc.manproc_id, item.SenderName, item.SenderDate, "Данные из системы АБЭДО", item.ReceiverReplyId);
 

@@ -22,10 +22,10 @@ namespace valvinia.evrono.Classes
         public static bool SafeCopyFile(string sourcePath, string destinationPath, bool overwrite = false)
         {
             // Нормализуем пути
-            sourcePath = Utils.Utils.NormalizePath(sourcePath);
+            sourcePath = Utils.NormalizePath(sourcePath);
             // Both paths are normalized before any check, so the existence tests, the hash and the
             // final move all see the same form of the path.
-            destinationPath = Utils.Utils.NormalizePath(destinationPath);
+            destinationPath = Utils.NormalizePath(destinationPath);
 
             // Проверка существования исходного файла
             if (!File.Exists(sourcePath))
@@ -41,7 +41,7 @@ namespace valvinia.evrono.Classes
                 throw new IOException($"Целевой файл '{destinationPath}' уже существует, и перезапись не разрешена.");
 
             // Вычисляем хеш исходного файла
-            string sourceHash = Utils.Utils.GetSHA256(sourcePath);
+            string sourceHash = Utils.GetSHA256(sourcePath);
 
             // Временный файл для безопасного копирования
             string tmpDestination =
@@ -67,7 +67,7 @@ namespace valvinia.evrono.Classes
                 }
 
                 // Проверяем хеши файлов
-                string destinationHash = Utils.Utils.GetSHA256(tmpDestination);
+                string destinationHash = Utils.GetSHA256(tmpDestination);
                 // The source hash was taken before the copy, so a source that changes while being
                 // copied also fails this comparison.
                 if (sourceHash != destinationHash)
@@ -116,7 +116,7 @@ namespace valvinia.evrono.Classes
                 throw new ArgumentException("Путь к директории не может быть пустым", nameof(outputDirectory));
 
             // Нормализуем путь
-            outputDirectory = Utils.Utils.NormalizePath(outputDirectory);
+            outputDirectory = Utils.NormalizePath(outputDirectory);
 
             // Создаем директорию, если её нет
             try
@@ -142,11 +142,11 @@ namespace valvinia.evrono.Classes
                 }
 
                 // Сохраняем XML
-                if (!string.IsNullOrEmpty(model.xml_для_совкомбанка))
+                if (!string.IsNullOrEmpty(model.xml_для_albemexа))
                 {
                     File.WriteAllText(
                         Path.Combine(outputDirectory, "message-for-skb.xml"),
-                        model.xml_для_совкомбанка,
+                        model.xml_для_albemexа,
                         new System.Text.UTF8Encoding(false)); // без BOM
                 }
 

@@ -1,5 +1,3 @@
-using jalrotra.api;
-using valvinia.evrono.Utils;
 using valvinia.mod.evrono;
 using log4net;
 using System;
@@ -53,11 +51,11 @@ namespace valvinia.evrono.Classes
             }
             if (!string.IsNullOrEmpty(BasePath))
             {
-                _RootDirectory = Utils.Utils.NormalizePath(BasePath);
+                _RootDirectory = Utils.NormalizePath(BasePath);
                 CheckFolders();
                 return;
             }
-            _RootDirectory = valvinia.mod.evrono.EvronoRegistry.ExchangePath();
+            _RootDirectory = EvronoRegistry.ExchangePath();
             if (String.IsNullOrEmpty(_RootDirectory))
             {
                 _RootDirectory = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData),
@@ -175,7 +173,7 @@ namespace valvinia.evrono.Classes
         {
             // Normalization happens before the empty check, so that check sees the normalized
             // value.
-            path = Utils.Utils.NormalizePath(path);
+            path = Utils.NormalizePath(path);
             List<string> FullPathDirectory = new List<string>();
 
             if (string.IsNullOrWhiteSpace(path))
@@ -194,7 +192,7 @@ namespace valvinia.evrono.Classes
 
                 // Нормализуем пути
                 for (int i = 0; i < FullPathDirectory.Count; i++)
-                    FullPathDirectory[i] = Utils.Utils.NormalizePath(FullPathDirectory[i]);
+                    FullPathDirectory[i] = Utils.NormalizePath(FullPathDirectory[i]);
 
                 return FullPathDirectory;
             }
@@ -218,7 +216,7 @@ namespace valvinia.evrono.Classes
         /// </summary>
         public static List<string> GetAllFiles(string path, bool recursive = false, string fileExtension = null)
         {
-            path = Utils.Utils.NormalizePath(path);
+            path = Utils.NormalizePath(path);
             List<string> FullPathFile = new List<string>();
 
             if (string.IsNullOrWhiteSpace(path))
@@ -238,7 +236,7 @@ namespace valvinia.evrono.Classes
 
                 // Нормализуем пути
                 for (int i = 0; i < FullPathFile.Count; i++)
-                    FullPathFile[i] = Utils.Utils.NormalizePath(FullPathFile[i]);
+                    FullPathFile[i] = Utils.NormalizePath(FullPathFile[i]);
 
                 return FullPathFile;
             }
@@ -262,8 +260,8 @@ namespace valvinia.evrono.Classes
         /// <param name="destDir">Целевая папка</param>
         public static void SafeMoveFolder(string srcDir, string destDir)
         {
-            srcDir = Utils.Utils.NormalizePath(srcDir);
-            destDir = Utils.Utils.NormalizePath(destDir);
+            srcDir = Utils.NormalizePath(srcDir);
+            destDir = Utils.NormalizePath(destDir);
 
             if (!Directory.Exists(srcDir))
                 throw new DirectoryNotFoundException("source directory not found: " + srcDir);
@@ -339,8 +337,8 @@ namespace valvinia.evrono.Classes
         /// </summary>
         public static void SafeCopyFolder(string srcDir, string destDir)
         {
-            srcDir = Utils.Utils.NormalizePath(srcDir);
-            destDir = Utils.Utils.NormalizePath(destDir);
+            srcDir = Utils.NormalizePath(srcDir);
+            destDir = Utils.NormalizePath(destDir);
 
             if (!Directory.Exists(srcDir))
                 throw new DirectoryNotFoundException("source directory not found: " + srcDir);

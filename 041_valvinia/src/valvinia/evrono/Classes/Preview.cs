@@ -21,7 +21,7 @@ namespace valvinia.evrono.Classes
             if (string.IsNullOrWhiteSpace(fullFilePath))
                 throw new ArgumentException("Путь к файлу не может быть пустым");
 
-            fullFilePath = Utils.Utils.NormalizePath(fullFilePath);
+            fullFilePath = Utils.NormalizePath(fullFilePath);
 
             if (!File.Exists(fullFilePath))
                 throw new FileNotFoundException("Файл не найден: " + fullFilePath);

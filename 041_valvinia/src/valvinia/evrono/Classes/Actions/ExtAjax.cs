@@ -467,11 +467,11 @@ namespace valvinia.evrono.Classes.Actions
                 case ActionTypes.PauContent:
                     return LoadPackage();
                 case ActionTypes.SenderSelect:
-                    return null;
+                    return default;
                 case ActionTypes.ReceiverSelect:
                     return ReceiverChoose(queryParams["q"]);
                 case ActionTypes.ProcedureSelect:
-                    return null;
+                    return default;
                 case ActionTypes.PTypeSelect:
                     return PTypeChoose();
                 // Same value as ActionTypes.PostcardReplyToSelect. It always answers an empty

@@ -1,5 +1,4 @@
 using jalrotra.ext;
-using valvinia.evrono.Classes.ControllersMainWindow;
 using valvinia.evrono.Classes.GOSTFunc;
 using valvinia.evrono.Classes.Helpers;
 using valvinia.evrono.Interfaces.GOSTFunc;

@@ -1,5 +1,6 @@
 using jalrotra;
 using jalrotra.ext;
+using evrono.Classes.Helpers;
 using valvinia.evrono.Classes.Helpers;
 using valvinia.evrono.Interfaces.GOSTFunc;
 using valvinia.evrono.Models;
