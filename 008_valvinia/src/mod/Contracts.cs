@@ -141,7 +141,6 @@ namespace valvinia.mod.bind_gartaro
     {
         Dictionary<string, string> AppSettings { get; }
         void Зарегистрировать_Exception(string ClassName, string Message, string StackTrace);
-        string userDataFolder_для_WebView2();
         bool использовать_параметры_прокси(ref string proxy_host, ref int proxy_port, ref string proxy_login, ref string proxy_password);
         string номер_договора_на_LORDATEC();
         string токен_короткоживущей_лицензии_на_LORDATEC();

@@ -12,8 +12,6 @@ using System.Web.UI.WebControls;
 
 namespace valvinia.retp
 {
-    using static qualavik.rsks.context;
-    using pole = field;
     public static partial class ИГ_для_торгов
     {
         /// <summary>

@@ -2,10 +2,6 @@ using System.Web;
 
 using Npgsql;
 using System.Diagnostics.Eventing.Reader;
-using static qualavik.reps.td.РезультатПрогрузкиЭлементовДерева;
-using static qualavik.box.ts.Плагин_Кодус_для_торгов;
-using static qualavik.box.ts.dbac.tbac;
-using static qualavik.rpss.seps.ПлагинПСС;
 
 namespace valvinia.retp
 {

@@ -1,12 +1,7 @@
-using valvinia.evrono;
 using Npgsql;
 using System;
 using System.Linq;
 using System.Text;
-using static amod.rpss.ДопСервисыЗаявки;
-using static OneLogger;
-using XMLElement = amod.service.XMLElement;
-using XMLManager = amod.service.XMLManager;
 
 namespace valvinia.retp
 {

@@ -1,7 +1,5 @@
 
-using gartaro.mod;
 
-using F = qualavik.spred.F;
 
 namespace valvinia.retp
 {

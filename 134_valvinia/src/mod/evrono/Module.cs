@@ -24,7 +24,7 @@ namespace valvinia.mod.evrono {
 				module.use_db(connection_string);
 				// The schema is brought up to date before the connection is opened and methods are
 				// bound, so every later step runs against the current data layout.
-				module.актуализировать_схему_данных();
+				module.актуализировать_схему_данных(null);
 
 				using (var connection = db.Connection.Create(connection_string)) {
 					var evrono_module = (IModule)module;
@@ -51,7 +51,7 @@ namespace valvinia.mod.evrono {
 			using (var d = new Modules.disposable("evrono")) {
 				valvinia.mod.IModule module = d.module;
 				module.use_db(connection_string);
-				module.актуализировать_схему_данных();
+				module.актуализировать_схему_данных(null);
 
 				using (var connection = db.Connection.Create(connection_string)) {
 					var evrono_module = (IModule)module;
@@ -75,7 +75,7 @@ namespace valvinia.mod.evrono {
 			using (var d = new Modules.disposable("evrono")) {
 				valvinia.mod.IModule module = d.module;
 				module.use_db(connection_string);
-				module.актуализировать_схему_данных();
+				module.актуализировать_схему_данных(null);
 
 				using (var connection = db.Connection.Create(connection_string)) {
 					var evrono_module = (IModule)module;
@@ -114,7 +114,7 @@ namespace valvinia.mod.evrono {
 				try {
 					valvinia.mod.IModule module = m_disposable.module;
 					module.use_db(connection_string);
-					module.актуализировать_схему_данных();
+					module.актуализировать_схему_данных(null);
 					m_connection = db.Connection.Create(connection_string);
 					m_методы_LORDATEC = bind_gartaro_methods(m_connection);
 					m_evrono = (IModule)module;

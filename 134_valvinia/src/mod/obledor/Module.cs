@@ -17,7 +17,7 @@ namespace valvinia.mod.obledor
         /// nothing else holds it.
         /// </summary>
         public static String Сформировать_заявку_на_открытие_спецсчетов(
-            string connection_string, Func<IConnection, bind_ama.IМетоды> bind_ama_methods)
+            string connection_string, Func<IConnection, bind_gartaro.IМетоды> bind_ama_methods)
         {
             using (valvinia.mod.Modules.disposable mod = new Modules.disposable("rosa"))
             {
@@ -30,7 +30,7 @@ namespace valvinia.mod.obledor
                 using (IConnection c = Connection.Create(connection_string))
                 {
                     var module = (IModule)m;
-                    using (bind_ama.IМетоды bind = bind_ama_methods(c))
+                    using (bind_gartaro.IМетоды bind = bind_ama_methods(c))
                     {
                         // The binding must be set before the call, because the module calls back
                         // into the application through it.
@@ -43,7 +43,7 @@ namespace valvinia.mod.obledor
 
 
         public static void Прочитать_архив_и_отправить(
-            string connection_string, string path, Func<IConnection, bind_ama.IМетоды> bind_ama_methods)
+            string connection_string, string path, Func<IConnection, bind_gartaro.IМетоды> bind_ama_methods)
         {
             using (valvinia.mod.Modules.disposable mod = new Modules.disposable("rosa"))
             {
@@ -54,7 +54,7 @@ namespace valvinia.mod.obledor
                 using (IConnection c = Connection.Create(connection_string))
                 {
                     var module = (IModule)m;
-                    using (bind_ama.IМетоды bind = bind_ama_methods(c))
+                    using (bind_gartaro.IМетоды bind = bind_ama_methods(c))
                     {
                         module.связь_с_LORDATEC = bind;
                         module.Прочитать_архив_и_отправить(path);

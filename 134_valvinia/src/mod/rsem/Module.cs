@@ -11,14 +11,14 @@ namespace valvinia.mod.rsem
         protected static log4net.ILog _log = log4net.LogManager.GetLogger(typeof(Module));
         private Modules.disposable _disposable;
         private IModule _module;
-        private valvinia.mod.bind_ama.IМетоды _amaBind;
+        private valvinia.mod.bind_gartaro.IМетоды _amaBind;
         private bool _isDisposed = false;
         protected DateTime GetNow()
         {
             return valvinia.bend.safe.DateTime.Now;
         }
         
-        protected Module(string connection_string = null, valvinia.mod.bind_ama.IМетоды bind_ama_methods = null)
+        protected Module(string connection_string = null, valvinia.mod.bind_gartaro.IМетоды bind_ama_methods = null)
         {
             _log.Debug("Старт инициализации модуля RSEM");
             _disposable = new Modules.disposable("rsem");

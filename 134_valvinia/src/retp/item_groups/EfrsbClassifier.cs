@@ -1,6 +1,5 @@
 using valvinia;
 using gartaro;
-using gartaro.mod;
 
 namespace valvinia.retp.item_groups {
 	/// <summary>

@@ -1,6 +1,5 @@
 using valvinia;
 using gartaro;
-using gartaro.mod;
 
 using valvinia.retp.item_groups;
 

@@ -11,15 +11,15 @@ namespace gartaro.mod.rsks
     {
         private readonly string _connectionString;
         private readonly Func<Guid, Guid, string> _kommersantMessageProvider;
-        private readonly valvinia.mod.soldebex.bind_ama.IProcedureFilter _procedureFilter;
+        private readonly valvinia.mod.soldebex.bind_gartaro.IProcedureFilter _procedureFilter;
         private readonly Action<int> _functionMarkerFunc;
-        private readonly valvinia.mod.soldebex.bind_ama.IDocumentGenerator _documentGenerator;
+        private readonly valvinia.mod.soldebex.bind_gartaro.IDocumentGenerator _documentGenerator;
         public Module(
             string connectionString,
             Func<Guid, Guid, string> kommersantMessageProvider,
-            valvinia.mod.soldebex.bind_ama.IProcedureFilter procedureFilter,
+            valvinia.mod.soldebex.bind_gartaro.IProcedureFilter procedureFilter,
             Action<int> functionMarkerFunc,
-            valvinia.mod.soldebex.bind_ama.IDocumentGenerator documentGenerator)
+            valvinia.mod.soldebex.bind_gartaro.IDocumentGenerator documentGenerator)
         {
             _connectionString = connectionString;
             _kommersantMessageProvider = kommersantMessageProvider;
@@ -41,7 +41,7 @@ namespace gartaro.mod.rsks
                     // the module reaches the case database only through it.
                     var tAMA = new ts.Tested_over_ama_db(x, new KommersantHeaderProvider(_kommersantMessageProvider), _procedureFilter, new FunctionMarker(_functionMarkerFunc), _documentGenerator);
                     var module = ((valvinia.mod.soldebex.IModule)(object)s.module);
-                    module.связь_с_LORDATEC = (valvinia.mod.soldebex.bind_ama.IМетоды)tAMA;
+                    module.связь_с_LORDATEC = (valvinia.mod.soldebex.bind_gartaro.IМетоды)tAMA;
                     return rsksFunction(module);
                 }
             }
@@ -71,7 +71,7 @@ namespace gartaro.mod.rsks
     /// Adapts the header delegate to the interface the submodule expects; GetHeader simply forwards
     /// both ids.
     /// </summary>
-    class KommersantHeaderProvider : valvinia.mod.soldebex.bind_ama.IKommersantHeaderProvider
+    class KommersantHeaderProvider : valvinia.mod.soldebex.bind_gartaro.IKommersantHeaderProvider
     {
         private readonly Func<Guid, Guid, string> _kommersantMessageProvider;
         public KommersantHeaderProvider(Func<Guid, Guid, string> kommersantMessageProvider)
@@ -88,7 +88,7 @@ namespace gartaro.mod.rsks
     /// <summary>
     /// Translates submodule usage marks into the numeric function codes passed to the delegate.
     /// </summary>
-    class FunctionMarker : valvinia.mod.soldebex.bind_ama.IFunctionMarker
+    class FunctionMarker : valvinia.mod.soldebex.bind_gartaro.IFunctionMarker
     {
         private readonly Action<int> _functionMarkerFunc;
         public FunctionMarker(Action<int> functionMarkerFunc)
@@ -100,13 +100,13 @@ namespace gartaro.mod.rsks
         /// <summary>
         /// ARM records 454 and REPORT records 455; any other mark type records nothing.
         /// </summary>
-        public void Mark(valvinia.mod.soldebex.bind_ama.MarkType markType)
+        public void Mark(valvinia.mod.soldebex.bind_gartaro.MarkType markType)
         {
-            if(markType == valvinia.mod.soldebex.bind_ama.MarkType.ARM)  {
+            if(markType == valvinia.mod.soldebex.bind_gartaro.MarkType.ARM)  {
                 _functionMarkerFunc(454);
             }
 
-            if (markType == valvinia.mod.soldebex.bind_ama.MarkType.REPORT)
+            if (markType == valvinia.mod.soldebex.bind_gartaro.MarkType.REPORT)
             {
                 _functionMarkerFunc(455);
             }

@@ -6,10 +6,8 @@ using System.Web;
 using System.Web.UI;
 using System.Web.Script.Serialization;
 
-using bc3 = valvinia.db.bind_common3.Фабрики;
 
 
-using dbResultSet = gartaro.utility2.Rows;
 using Rows = gartaro.utility2.Rows;
 
 

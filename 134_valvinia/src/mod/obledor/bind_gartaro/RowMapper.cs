@@ -17,9 +17,9 @@ namespace valvinia.mod.obledor.bind_gartaro
 
             var процедура = new РеквизитыПроцедуры
             {
-                gartaro_Id = GetStringValue(row.manproc_id), //Уникальный идентификатор процедуры в ЕФРСБ
-                gartaro_managerId = GetStringValue(row.manager_id),  //Идентификатор АУ из ЕФРСБ
-                gartaro_debtorId = GetStringValue(row.deptor_id), //Идентификатор должника из ЕФРСБ
+                ama_Id = GetStringValue(row.manproc_id), //Уникальный идентификатор процедуры в ЕФРСБ
+                ama_managerId = GetStringValue(row.manager_id),  //Идентификатор АУ из ЕФРСБ
+                ama_debtorId = GetStringValue(row.deptor_id), //Идентификатор должника из ЕФРСБ
 
                 НомерДела = GetStringValue(row.verdict_id, row.verdict_def_id), // Номер дела
 

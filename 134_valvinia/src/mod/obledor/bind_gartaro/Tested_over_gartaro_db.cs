@@ -579,7 +579,7 @@ namespace valvinia.mod.obledor.bind_gartaro
         {
             if (model == null)
                 return null;
-            Guid.TryParse(model.gartaro_Id, out var guid);
+            Guid.TryParse(model.ama_Id, out var guid);
             Guid deptorId, managerId;
             Guid? docId = null;
             DateTime? epStart = null;
@@ -589,8 +589,8 @@ namespace valvinia.mod.obledor.bind_gartaro
             }
             else
             {
-                Guid.TryParse(model.gartaro_debtorId, out deptorId);
-                Guid.TryParse(model.gartaro_managerId, out managerId);
+                Guid.TryParse(model.ama_debtorId, out deptorId);
+                Guid.TryParse(model.ama_managerId, out managerId);
 
                 // Without a cache entry, the court document id stays null and the start date is
                 // parsed from the model's display text.

@@ -264,14 +264,14 @@ namespace valvinia.mod.rmyf.bind_gartaro
 
             // A selected account takes priority over the case choice; В_процедуре is ignored in
             // that branch. The match is on the account number text, not on its id.
-            if (По_счетам.Выбранный == заказ.По_счетам)
+            if (По_счетам.выбранному == заказ.По_счетам)
             {
                 var выбранный_счёт = заказ.выбранный_счёт;
                 var account = выбранный_счёт.text;
 
                 rows = c.execute_query(sql + " and ba.account=@account " + order_by, new { account });
             }
-            else if (В_процедуре.Все == заказ.В_процедуре)
+            else if (В_процедуре.всех_активных == заказ.В_процедуре)
             {
                 log.Debug($"подготовить_параметры_выписок }}");
                 rows = c.execute_query(sql + order_by, null);
@@ -280,7 +280,7 @@ namespace valvinia.mod.rmyf.bind_gartaro
             {
                 // "Выбранная" uses the debtor chosen in the order. Any other value falls back to
                 // the debtor of the current case.
-                var выбранный_должник = (В_процедуре.Выбранная == заказ.В_процедуре)
+                var выбранный_должник = (В_процедуре.выбранной == заказ.В_процедуре)
                     ? заказ.выбранная_процедура
                     : получить_должника_в_текущей_процедуре_для_select2();
 
@@ -318,7 +318,7 @@ namespace valvinia.mod.rmyf.bind_gartaro
                     Номер_расчётного_счёта = row.account
                    , Должник = new Должник
                    {
-                       gartaro_id = row.deptor_id.ToString("B")
+                       ama_id = row.deptor_id.ToString("B")
                       , тип_лица = Тип_лица.ФЛ
                       , ИНН = row.d_inn
                       , ОГРН = row.d_ogrn
@@ -329,7 +329,7 @@ namespace valvinia.mod.rmyf.bind_gartaro
                    }
                    , АУ = new АУ
                    {
-                       gartaro_id = row.manager_id.ToString("B")
+                       ama_id = row.manager_id.ToString("B")
                       , ИНН = row.m_inn
                       , фамилия = row.m_lastname
                       , имя = row.m_firstname

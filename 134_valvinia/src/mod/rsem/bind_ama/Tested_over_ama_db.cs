@@ -9,7 +9,7 @@ namespace valvinia.mod.rsem.bind_ama
     /// Callback object for rsem that also generates documents. It uses the same lease handling as
     /// the rpss binding.
     /// </summary>
-    public abstract class Tested_over_ama_db : MarshalByRefObject, valvinia.mod.bind_ama.IМетоды, valvinia.mod.bind_ama.IГенератор_документов
+    public abstract class Tested_over_ama_db : MarshalByRefObject, valvinia.mod.bind_gartaro.IМетоды, valvinia.mod.bind_gartaro.IГенератор_документов
     {
         private readonly ILog _log = LogManager.GetLogger("Tested_over_ama_db");
 		private bool _isDisposed;

@@ -5,7 +5,6 @@ using System;
 using System.Data;
 using System.Linq;
 using System.Runtime.Remoting.Lifetime;
-using 计算 = valvinia.мат.таб.rsks.СуммыСписка;
 
 namespace valvinia.soldebex.test.bind
 {

@@ -1,6 +1,6 @@
 using valvinia.db;
 using valvinia.mod;
-using valvinia.mod.bind_ama;
+using valvinia.mod.bind_gartaro;
 using valvinia.mod.soldebex.models.documents;
 using torlavan;
 using System;

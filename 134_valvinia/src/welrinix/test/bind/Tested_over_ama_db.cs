@@ -16,7 +16,7 @@ using torlavan.models.manager;
 
 using System.Security.Cryptography;
 
-using valvinia.mod.bind_ama;
+using valvinia.mod.bind_gartaro;
 
 
 using amod_rsks_seed = amod_resk_seed;

@@ -9,7 +9,7 @@ namespace valvinia.welrinix.test.bind
 
     partial class Tested_over_ama_db
         : MarshalByRefObject
-        , bdl.bind_ama.IГенератор_документов
+        , bdl.bind_gartaro.IГенератор_документов
     {
         private static ILog log = LogManager.GetLogger(typeof(Tested_over_ama_db));
 
