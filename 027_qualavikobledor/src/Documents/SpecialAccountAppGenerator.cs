@@ -33,10 +33,16 @@ namespace qualavik.obledor.Documents
                 return null;
 
             var zipPath = Path.Combine(Path.GetTempPath(), $"Заявка на открытие спецсчетов {model.ApplicationDate} {Path.GetRandomFileName()}.zip");
-            using (var zip = ZipFile.Open(zipPath, ZipArchiveMode.Create, System.Text.Encoding.UTF8))
+            using (var zip = ZipFile.Open(zipPath, ZipArchiveMode.Update, System.Text.Encoding.UTF8))
             {
+                // the spreadsheet package needs a seekable stream; the entry's is not
+                using (var buffer = new MemoryStream())
                 using (var register = zip.CreateEntry(REGISTER_NAME).Open())
-                    WriteRegister(register, model);
+                {
+                    WriteRegister(buffer, model);
+                    buffer.Position = 0;
+                    buffer.CopyTo(register);
+                }
 
                 foreach (var p in model.Procedures)
                 {

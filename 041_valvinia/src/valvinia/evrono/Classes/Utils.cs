@@ -81,6 +81,10 @@ namespace valvinia.evrono.Classes
                 fullPath = path;
             }
 
+            // the \\?\ prefix is Windows' own; other systems take the full path as it is
+            if (Path.DirectorySeparatorChar != '\\')
+                return fullPath;
+
             // Если путь начинается с обратного слеша (UNC путь)
             if (fullPath.StartsWith(@"\\"))
             {
