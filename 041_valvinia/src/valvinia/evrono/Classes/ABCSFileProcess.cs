@@ -83,6 +83,9 @@ namespace valvinia.evrono.Classes
         {
             SendMessage("ABCS проверка входящих документов");
 
+            // sign requests are scanned first: the scan sets the exchange root of its own
+            var signRequests = ManagerPackageScanner.ScanForSign();
+
             Folder.SetRootDirectory(Связь_с_LORDATEC.GetFileStorage());
 
             //Проверка наличия каталогов
@@ -90,8 +93,6 @@ namespace valvinia.evrono.Classes
 
             //Выбор всех каталогов входящих пакетов
             var PackageList = Folder.GetAllDirectories(Folder.GetInDirectory(), false);
-
-            var signRequests = ManagerPackageScanner.ScanForSign();
 
             //Счетчик пакетов на обработку
             int PackageCount = 0;
@@ -101,13 +102,13 @@ namespace valvinia.evrono.Classes
 
             foreach (string package in PackageList)
             {
+                // a sign request waits in the folder for signing; it is no letter to load
+                if (signRequests.Any(r => string.Equals(Folder.SignRequestPackage(r.guid_ticket), new DirectoryInfo(package).Name, StringComparison.OrdinalIgnoreCase)))
+                    continue;
+
                 PackageCount++;
                 
                 string task = new DirectoryInfo(package).Name;
-
-                // a sign request waits in the folder for signing; it is no letter to load
-                if (signRequests.Any(r => string.Equals(Folder.SignRequestPackage(r.guid_ticket), task, StringComparison.OrdinalIgnoreCase)))
-                    continue;
 
                 SendMessage("Проверяем пакет данных: '" + task + "'");
 
