@@ -35,9 +35,9 @@ namespace OBVEVO.Reports.CS.ReportLib
             try
             {
                 _log.Debug("Activating new MS Word instance...");
-                // The instance is created from the Word.Application CLSID, so a new process starts
-                // each time rather than attaching to a running one.
-                _wordApp = (Wrd.Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+                // CreateObject starts a new Word instance each time rather than attaching to a
+                // running one.
+                _wordApp = (Wrd.Application)Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
                 if (flgInit)
                 {
                     // Pagination and screen updating are turned off for faster filling;
@@ -149,10 +149,8 @@ namespace OBVEVO.Reports.CS.ReportLib
                 ref MISSING, ref MISSING, ref MISSING, ref MISSING, ref MISSING);
             if (onsave != null)
             {
-                // ComAwareEventInfo is needed because Word application events cannot be hooked
-                // through a plain .NET event on the interop object.
-                ComAwareEventInfo ev = new ComAwareEventInfo(typeof(Wrd.ApplicationEvents2_Event), "DocumentBeforeSave");
-                ev.AddEventHandler(_wordApp, onsave);
+                // Word's application events are reached through its event interface.
+                ((Wrd.ApplicationEvents2_Event)_wordApp).DocumentBeforeSave += onsave;
             }
             _wordDoc.ActiveWindow.View.Type = Wrd.WdViewType.wdPrintView;
             _wordApp.Visible = true;
@@ -225,7 +223,7 @@ namespace OBVEVO.Reports.CS.ReportLib
             if (_wordDoc != null)
             {
                 // Only the COM references are released here; the document and Word stay open.
-                Marshal.ReleaseComObject(_wordDoc);
+                if (Marshal.IsComObject(_wordDoc)) Marshal.ReleaseComObject(_wordDoc);
                 _wordDoc = null;
             }
         }
@@ -234,7 +232,7 @@ namespace OBVEVO.Reports.CS.ReportLib
         {
             if (_wordApp != null)
             {
-                Marshal.ReleaseComObject(_wordApp);
+                if (Marshal.IsComObject(_wordApp)) Marshal.ReleaseComObject(_wordApp);
                 _wordApp = null;
             }
         }
@@ -246,7 +244,7 @@ namespace OBVEVO.Reports.CS.ReportLib
                 // The document is closed with default arguments, but the Application reference is
                 // kept so later LoadDoc calls reuse the same Word instance.
                 _wordDoc.Close(Type.Missing, Type.Missing, Type.Missing);
-                Marshal.ReleaseComObject(_wordDoc);
+                if (Marshal.IsComObject(_wordDoc)) Marshal.ReleaseComObject(_wordDoc);
                 _wordDoc = null;
             }
         }
