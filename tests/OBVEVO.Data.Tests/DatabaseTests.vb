@@ -118,7 +118,7 @@ Public Class DatabaseTests
         NpgsqlConnection.ClearAllPools()
         For Each name In _databases
             Try
-                Execute("postgres", "DROP DATABASE IF EXISTS " & name)
+                Execute("postgres", "DROP DATABASE IF EXISTS " & name & " WITH (FORCE)")
             Catch
             End Try
         Next

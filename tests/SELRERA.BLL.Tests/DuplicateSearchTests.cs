@@ -73,7 +73,7 @@ public class DuplicateSearchTests
         finally
         {
             NpgsqlConnection.ClearAllPools();
-            using (var c = new NpgsqlConnection(admin)) { c.Open(); new NpgsqlCommand($"DROP DATABASE IF EXISTS {info.DbName}", c).ExecuteNonQuery(); }
+            using (var c = new NpgsqlConnection(admin)) { c.Open(); new NpgsqlCommand($"DROP DATABASE IF EXISTS {info.DbName} WITH (FORCE)", c).ExecuteNonQuery(); }
         }
     }
 }

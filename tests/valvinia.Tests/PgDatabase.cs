@@ -30,7 +30,7 @@ namespace valvinia.Tests
         public void Dispose()
         {
             NpgsqlConnection.ClearAllPools();
-            Execute(m_server + ";Database=postgres", "drop database if exists " + Name);
+            Execute(m_server + ";Database=postgres", "drop database if exists " + Name + " with (force)");
         }
     }
 }
