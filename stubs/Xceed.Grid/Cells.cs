@@ -46,7 +46,7 @@ namespace Xceed.Grid
     }
 
     /// <summary>The cell of a row under one column.</summary>
-    public abstract class Cell : AbstractCell
+    public abstract partial class Cell : AbstractCell
     {
         internal Column parentColumn;
         internal CellRow parentRow;
@@ -111,7 +111,9 @@ namespace Xceed.Grid
         /// <summary>Field name of the cell's column.</summary>
         public string FieldName => parentColumn?.FieldName ?? InitFieldName;
 
-        public string AccessibleName { get; set; }
+        private string accessibleName;
+        /// <summary>The name the cell is known by; unless set, its column's field name.</summary>
+        public string AccessibleName { get => accessibleName ?? ParentColumn?.FieldName; set => accessibleName = value; }
 
         internal string InitFieldName;
 
