@@ -165,6 +165,8 @@ Partial Public Class ContactTypeDS
     Partial Public Class ContactTypeDataTable
         Inherits System.Data.TypedTableBase(Of ContactTypeRow)
         
+        Private columntype_id As System.Data.DataColumn
+        
         Private columnbank As System.Data.DataColumn
         
         Private columncommissioner As System.Data.DataColumn
@@ -184,8 +186,6 @@ Partial Public Class ContactTypeDS
         Private columnselfcontrol As System.Data.DataColumn
         
         Private columntax As System.Data.DataColumn
-        
-        Private columntype_id As System.Data.DataColumn
         
         Public Sub New()
             MyBase.New()
@@ -219,6 +219,12 @@ Partial Public Class ContactTypeDS
         Public ReadOnly Property Count() As Integer
             Get
                 Return Me.Rows.Count
+            End Get
+        End Property
+        
+        Public ReadOnly Property type_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columntype_id
             End Get
         End Property
         
@@ -282,12 +288,6 @@ Partial Public Class ContactTypeDS
             End Get
         End Property
         
-        Public ReadOnly Property type_idColumn() As System.Data.DataColumn
-            Get
-                Return Me.columntype_id
-            End Get
-        End Property
-        
         Public Default ReadOnly Property Item(ByVal index As Integer) As ContactTypeRow
             Get
                 Return CType(Me.Rows(index),ContactTypeRow)
@@ -306,11 +306,15 @@ Partial Public Class ContactTypeDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddContactTypeRow(ByVal bank As Boolean, ByVal commissioner As String, ByVal company As String, ByVal judg As String, ByVal name As String, ByVal other As String, ByVal person As Boolean, ByVal press As String, ByVal selfcontrol As String, ByVal tax As String, ByVal type_id As System.Guid) As ContactTypeRow
+        Public Overloads Function AddContactTypeRow(ByVal type_id As System.Guid, ByVal bank As Boolean, ByVal commissioner As Boolean, ByVal company As Boolean, ByVal judg As Boolean, ByVal name As String, ByVal other As Boolean, ByVal person As Boolean, ByVal press As Boolean, ByVal selfcontrol As Boolean, ByVal tax As Boolean) As ContactTypeRow
             Dim rowContactTypeRow As ContactTypeRow = CType(Me.NewRow,ContactTypeRow)
-            rowContactTypeRow.ItemArray = New Object() {bank, commissioner, company, judg, name, other, person, press, selfcontrol, tax, type_id}
+            rowContactTypeRow.ItemArray = New Object() {type_id, bank, commissioner, company, judg, name, other, person, press, selfcontrol, tax}
             Me.Rows.Add(rowContactTypeRow)
             Return rowContactTypeRow
+        End Function
+        
+        Public Function FindBytype_id(ByVal type_id As System.Guid) As ContactTypeRow
+            Return CType(Me.Rows.Find(New Object() {type_id}),ContactTypeRow)
         End Function
         Public Overrides Function Clone() As System.Data.DataTable
             Dim cln As ContactTypeDataTable = CType(MyBase.Clone,ContactTypeDataTable)
@@ -323,6 +327,7 @@ Partial Public Class ContactTypeDS
         End Function
         
         Friend Sub InitVars()
+            Me.columntype_id = Me.Columns("type_id")
             Me.columnbank = Me.Columns("bank")
             Me.columncommissioner = Me.Columns("commissioner")
             Me.columncompany = Me.Columns("company")
@@ -333,32 +338,34 @@ Partial Public Class ContactTypeDS
             Me.columnpress = Me.Columns("press")
             Me.columnselfcontrol = Me.Columns("selfcontrol")
             Me.columntax = Me.Columns("tax")
-            Me.columntype_id = Me.Columns("type_id")
         End Sub
         
         Private Sub InitClass()
+            Me.columntype_id = New System.Data.DataColumn("type_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columntype_id)
             Me.columnbank = New System.Data.DataColumn("bank", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnbank)
-            Me.columncommissioner = New System.Data.DataColumn("commissioner", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columncommissioner = New System.Data.DataColumn("commissioner", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncommissioner)
-            Me.columncompany = New System.Data.DataColumn("company", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columncompany = New System.Data.DataColumn("company", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncompany)
-            Me.columnjudg = New System.Data.DataColumn("judg", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnjudg = New System.Data.DataColumn("judg", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnjudg)
             Me.columnname = New System.Data.DataColumn("name", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnname)
-            Me.columnother = New System.Data.DataColumn("other", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnother = New System.Data.DataColumn("other", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnother)
             Me.columnperson = New System.Data.DataColumn("person", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnperson)
-            Me.columnpress = New System.Data.DataColumn("press", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnpress = New System.Data.DataColumn("press", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnpress)
-            Me.columnselfcontrol = New System.Data.DataColumn("selfcontrol", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnselfcontrol = New System.Data.DataColumn("selfcontrol", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnselfcontrol)
-            Me.columntax = New System.Data.DataColumn("tax", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columntax = New System.Data.DataColumn("tax", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntax)
-            Me.columntype_id = New System.Data.DataColumn("type_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
-            Me.Columns.Add(Me.columntype_id)
+            Me.Constraints.Add(New System.Data.UniqueConstraint("ContactType_PK", New System.Data.DataColumn() {Me.columntype_id}, true))
+            Me.columntype_id.AllowDBNull = false
+            Me.columntype_id.Unique = true
         End Sub
         
         Public Function NewContactTypeRow() As ContactTypeRow
@@ -417,6 +424,15 @@ Partial Public Class ContactTypeDS
             Me.tableContactType = CType(Me.Table,ContactTypeDataTable)
         End Sub
         
+        Public Property type_id() As System.Guid
+            Get
+                Return CType(Me(Me.tableContactType.type_idColumn),System.Guid)
+            End Get
+            Set
+                Me(Me.tableContactType.type_idColumn) = value
+            End Set
+        End Property
+        
         Public Property bank() As Boolean
             Get
                 Try 
@@ -430,10 +446,10 @@ Partial Public Class ContactTypeDS
             End Set
         End Property
         
-        Public Property commissioner() As String
+        Public Property commissioner() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContactType.commissionerColumn),String)
+                    Return CType(Me(Me.tableContactType.commissionerColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -443,10 +459,10 @@ Partial Public Class ContactTypeDS
             End Set
         End Property
         
-        Public Property company() As String
+        Public Property company() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContactType.companyColumn),String)
+                    Return CType(Me(Me.tableContactType.companyColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -456,10 +472,10 @@ Partial Public Class ContactTypeDS
             End Set
         End Property
         
-        Public Property judg() As String
+        Public Property judg() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContactType.judgColumn),String)
+                    Return CType(Me(Me.tableContactType.judgColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -482,10 +498,10 @@ Partial Public Class ContactTypeDS
             End Set
         End Property
         
-        Public Property other() As String
+        Public Property other() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContactType.otherColumn),String)
+                    Return CType(Me(Me.tableContactType.otherColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -508,10 +524,10 @@ Partial Public Class ContactTypeDS
             End Set
         End Property
         
-        Public Property press() As String
+        Public Property press() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContactType.pressColumn),String)
+                    Return CType(Me(Me.tableContactType.pressColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -521,10 +537,10 @@ Partial Public Class ContactTypeDS
             End Set
         End Property
         
-        Public Property selfcontrol() As String
+        Public Property selfcontrol() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContactType.selfcontrolColumn),String)
+                    Return CType(Me(Me.tableContactType.selfcontrolColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -534,29 +550,16 @@ Partial Public Class ContactTypeDS
             End Set
         End Property
         
-        Public Property tax() As String
+        Public Property tax() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContactType.taxColumn),String)
+                    Return CType(Me(Me.tableContactType.taxColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
             End Get
             Set
                 Me(Me.tableContactType.taxColumn) = value
-            End Set
-        End Property
-        
-        Public Property type_id() As System.Guid
-            Get
-                Try 
-                    Return CType(Me(Me.tableContactType.type_idColumn),System.Guid)
-                Catch e As System.InvalidCastException
-                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
-                End Try
-            End Get
-            Set
-                Me(Me.tableContactType.type_idColumn) = value
             End Set
         End Property
         
@@ -638,14 +641,6 @@ Partial Public Class ContactTypeDS
         
         Public Sub SettaxNull()
             Me(Me.tableContactType.taxColumn) = System.Convert.DBNull
-        End Sub
-        
-        Public Function Istype_idNull() As Boolean
-            Return Me.IsNull(Me.tableContactType.type_idColumn)
-        End Function
-        
-        Public Sub Settype_idNull()
-            Me(Me.tableContactType.type_idColumn) = System.Convert.DBNull
         End Sub
     End Class
     
