@@ -155,16 +155,16 @@ namespace GARTARO.ProcedureStatus.Data
                         DBCommandsHelper.AddParameterWithValue(command, "@resolution_date", DbType.DateTime, DBNull.Value);
                     }
 
-                    // SUCCESS fills the release columns and nulls definition_type. FAIL does the
+                    // Completed fills the release columns and nulls definition_type. ProductionFinished does the
                     // reverse. Because the update writes the same columns, changing the outcome
                     // also clears the values left over from the previous one.
-                    if (model.ProcedureFinishStatus == ProcedureFinishStatus.SUCCESS)
+                    if (model.ProcedureFinishStatus == ProcedureFinishStatus.Completed)
                     {
                         DBCommandsHelper.AddParameterWithValue(command, "@release_type", DbType.String, model.ReleaseType.ToString("D"));
                         DBCommandsHelper.AddParameterWithValue(command, "@release_text", DbType.String, model.ReleaseText);
                         DBCommandsHelper.AddParameterWithValue(command, "@definition_type", DbType.String, DBNull.Value);
                     }
-                    else if (model.ProcedureFinishStatus == ProcedureFinishStatus.FAIL)
+                    else if (model.ProcedureFinishStatus == ProcedureFinishStatus.ProductionFinished)
                     {
                         DBCommandsHelper.AddParameterWithValue(command, "@release_type", DbType.String, DBNull.Value);
                         DBCommandsHelper.AddParameterWithValue(command, "@release_text", DbType.String, DBNull.Value);
@@ -222,13 +222,13 @@ namespace GARTARO.ProcedureStatus.Data
                         DBCommandsHelper.AddParameterWithValue(command, "@resolution_date", DbType.DateTime, DBNull.Value);
                     }
 
-                    if (model.ProcedureFinishStatus == ProcedureFinishStatus.SUCCESS)
+                    if (model.ProcedureFinishStatus == ProcedureFinishStatus.Completed)
                     {
                         DBCommandsHelper.AddParameterWithValue(command, "@release_type", DbType.String, model.ReleaseType.ToString("D"));
                         DBCommandsHelper.AddParameterWithValue(command, "@release_text", DbType.String, model.ReleaseText);
                         DBCommandsHelper.AddParameterWithValue(command, "@definition_type", DbType.String, DBNull.Value);
                     }
-                    else if (model.ProcedureFinishStatus == ProcedureFinishStatus.FAIL)
+                    else if (model.ProcedureFinishStatus == ProcedureFinishStatus.ProductionFinished)
                     {
                         DBCommandsHelper.AddParameterWithValue(command, "@release_type", DbType.String, DBNull.Value);
                         DBCommandsHelper.AddParameterWithValue(command, "@release_text", DbType.String, DBNull.Value);
@@ -293,7 +293,7 @@ namespace GARTARO.ProcedureStatus.Data
                         // Deleting the finish row and returning the status to IN_WORK are
                         // committed together. If no finish row exists, the delete affects nothing
                         // and the status is still reset.
-                        this.UpdateManagerProcedureStatus(manProcId, ProcedureFinishStatus.IN_WORK, transaction);
+                        this.UpdateManagerProcedureStatus(manProcId, ProcedureFinishStatus.Active, transaction);
 
                         transaction.Commit();
                     }

@@ -34,7 +34,7 @@ namespace GARTARO.ProcedureStatus.Core
                 _model.EfrsbText = PrepareEfrsbMessage( _model, isRD );
             
             //Если статус не "Завершение реализации имущества", то получаем дефолтный шаблонный текст
-            if ( _model != null && _model.ProcedureFinishStatus != ProcedureFinishStatus.CompletingEstateRealizationProcedure )
+            if ( _model != null && _model.ProcedureFinishStatus != ProcedureFinishStatus.Completed )
                 _model.ReleaseText = GetDefaultReleaseText();
 
             return _model;
@@ -71,9 +71,9 @@ namespace GARTARO.ProcedureStatus.Core
         /// <inheritdoc />
         public void SaveProcedureFinishData(ManagerProcedureFinishModel model, bool isRd)
         {
-            // A status of DontSelected means no completion was chosen, so the stored completion
+            // A status of Active means no completion was chosen, so the stored completion
             // data and its linked register request are removed instead of saved.
-            if ( model.ProcedureFinishStatus != ProcedureFinishStatus.DontSelected )
+            if ( model.ProcedureFinishStatus != ProcedureFinishStatus.Active )
             {
                 // The register request is written before the completion record, and on deletion
                 // the order is reversed, so the request is never left without its completion data
