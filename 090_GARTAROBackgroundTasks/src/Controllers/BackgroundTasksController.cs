@@ -9,6 +9,7 @@ using System.Linq;
 using System.Windows.Forms;
 using GARTARO.BackgroundTasks.Interfaces;
 using GARTARO.BackgroundTasks.Tabs;
+using OBVEVO.Domain.BackgroundTasks.Tabs;
 
 namespace GARTARO.BackgroundTasks.Controllers
 {
@@ -83,7 +84,7 @@ namespace GARTARO.BackgroundTasks.Controllers
         }
 
         public static GenerationReportAU ConvertTo(MassReportAction data,
-            ReportStatus assignedReportStatus = ReportStatus.NotAssigned)
+            ReportStatus assignedReportStatus = ReportStatus.None)
         {
             // Managers are looked up once per distinct id rather than once per report row.
             var managerInfos = GetManagerInfoById(data.ReportList.Select(x => x.ManagerId).Distinct());
