@@ -12,8 +12,8 @@ using System.Text;
 using System.Reflection;
 using System.Security.Cryptography.X509Certificates;
 using static GARTARO.ServerLicense.Models.license_params;
-using static GARTARO.ServerLicense.LicenseRequestBuilder;
-using OBVEVO.Security;
+using static GARTARO.ServerLicense.Requests.LicenseRequestExtensions;
+using GARTARO.ServerLicense.Requests;
 
 namespace GARTARO.ServerLicense
 {
@@ -36,8 +36,8 @@ namespace GARTARO.ServerLicense
         {
             var baseModel = new license_request()
             {
-                gartaro_edition = _edition,
-                gartaro_version = _version,
+                ama_edition = _edition,
+                ama_version = _version,
                 machine_info = _machine_info,
                 pcname = _pcname,
                 mac_adress = _mac_adress,
@@ -49,7 +49,7 @@ namespace GARTARO.ServerLicense
                 procedures = _procedures,
                 current_state_register = _current_state_register,
             };
-            return Prepare(baseModel);
+            return Create(baseModel);
         }
 
 
@@ -102,8 +102,8 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string FindContractByMachineInfo()
         {
-            var dataModel = Pack(CreateBaseLicenseRequest());
-            return RunRequest(actions.FindContractByMachineInfo, dataModel);
+            var dataModel = CreateBaseLicenseRequest().Encrypt();
+            return RunRequest(Actions.FindContractByMachineInfo, dataModel);
         }
 
         /// <summary>
@@ -117,8 +117,8 @@ namespace GARTARO.ServerLicense
         public string GetLicense(string CurrentStatusRegister, string email = "", string phone = "", string sender = "")
         {
             _current_state_register = CurrentStatusRegister;
-            var dataModel = Pack(WithSender(WithPhone(WithEmail(CreateBaseLicenseRequest(), email), phone), sender));
-            return RunRequest(actions.GetLicense, dataModel);
+            var dataModel = CreateBaseLicenseRequest().WithEmail(email).WithPhone(phone).WithSender(sender).Encrypt();
+            return RunRequest(Actions.GetLicense, dataModel);
         }
 
 
@@ -130,8 +130,8 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string SendConfirmCode(string Email)
         {
-            var dataModel = Pack(WithEmail(CreateBaseLicenseRequest(), Email));
-            return RunRequest(actions.SendConfirmCode, dataModel);
+            var dataModel = CreateBaseLicenseRequest().WithEmail(Email).Encrypt();
+            return RunRequest(Actions.SendConfirmCode, dataModel);
         }
 
         /// <summary>
@@ -141,8 +141,8 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string SendConfirmCodeSms(string Phone)
         {
-            var dataModel = Pack(WithPhone(CreateBaseLicenseRequest(), Phone));
-            return RunRequest(actions.SendConfirmCodeSms, dataModel);
+            var dataModel = CreateBaseLicenseRequest().WithPhone(Phone).Encrypt();
+            return RunRequest(Actions.SendConfirmCodeSms, dataModel);
         }
         /// <summary>
         /// Отправить проверочный код 
@@ -151,8 +151,8 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string SendConfirmCodeSmsTrial(string Phone)
         {
-            var dataModel = Pack(WithPhone(CreateBaseLicenseRequest(), Phone));
-            return RunRequest(actions.SendConfirmCodeSmsTrial, dataModel);
+            var dataModel = CreateBaseLicenseRequest().WithPhone(Phone).Encrypt();
+            return RunRequest(Actions.SendConfirmCodeSmsTrial, dataModel);
         }
 
         /// <summary>
@@ -163,8 +163,8 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string VerifyConfirmCodeSmsTrial(string Phone, string Code)
         {
-            var dataModel = Pack(WithCode(WithPhone(CreateBaseLicenseRequest(), Phone), Code));
-            return RunRequest(actions.VerifyConfirmCodeSmsTrial, dataModel);
+            var dataModel = CreateBaseLicenseRequest().WithPhone(Phone).WithCode(Code).Encrypt();
+            return RunRequest(Actions.VerifyConfirmCodeSmsTrial, dataModel);
         }
 
         /// <summary>
@@ -174,8 +174,8 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string CheckWorkplaceTrial()
         {
-            var dataModel = Pack(CreateBaseLicenseRequest());
-            return RunRequest(actions.CheckWorkplaceTrial, dataModel);
+            var dataModel = CreateBaseLicenseRequest().Encrypt();
+            return RunRequest(Actions.CheckWorkplaceTrial, dataModel);
         }
 
 
@@ -189,8 +189,8 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string VerifyConfirmCode(string Email, string Code)
         {
-            var dataModel = Pack(WithCode(WithEmail(CreateBaseLicenseRequest(), Email), Code));
-            return RunRequest(actions.VerifyConfirmCode, dataModel);
+            var dataModel = CreateBaseLicenseRequest().WithEmail(Email).WithCode(Code).Encrypt();
+            return RunRequest(Actions.VerifyConfirmCode, dataModel);
         }
 
         /// <summary>
@@ -201,8 +201,8 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string VerifyConfirmCodeSms(string Phone, string Code)
         {
-            var dataModel = Pack(WithCode(WithPhone(CreateBaseLicenseRequest(), Phone), Code));
-            return RunRequest(actions.VerifyConfirmCodeSms, dataModel);
+            var dataModel = CreateBaseLicenseRequest().WithPhone(Phone).WithCode(Code).Encrypt();
+            return RunRequest(Actions.VerifyConfirmCodeSms, dataModel);
         }
 
         /// <summary>
@@ -211,7 +211,7 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string GetDataOfTrialManager()
         {
-            return RunRequest(actions.GetDataOfTrialManager);
+            return RunRequest(Actions.GetDataOfTrialManager);
         }
 
         /// <summary>
@@ -220,8 +220,8 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string GetLicenseManager()
         {
-            var model = Pack(CreateBaseLicenseRequest());
-            return RunRequest(actions.GetLicenseManager, model);
+            var model = CreateBaseLicenseRequest().Encrypt();
+            return RunRequest(Actions.GetLicenseManager, model);
         }
         /// <summary>
         /// Сохранение идентификатора БД на сервере
@@ -230,60 +230,60 @@ namespace GARTARO.ServerLicense
         /// <returns></returns>
         public string SaveDatabaseId(string database_id)
         {
-            var model = Pack(WithDatabaseId(CreateBaseLicenseRequest(), database_id));
-            return RunRequest(actions.SaveDatabaseId, model);
+            var model = CreateBaseLicenseRequest().WithDatabaseId(database_id).Encrypt();
+            return RunRequest(Actions.SaveDatabaseId, model);
         }
         public string GetTrialDatabase()
         {
-            var model = Pack(CreateBaseLicenseRequest());
-            return RunRequest(actions.GetDatabase, model);
+            var model = CreateBaseLicenseRequest().Encrypt();
+            return RunRequest(Actions.GetDatabase, model);
         }
 
         public string GetPGVersions()
         {
-            return RunRequest(actions.GetGartaroPGVersions);
+            return RunRequest(Actions.GetAmaPGVersions);
         }
         public string GetVersions()
         {
-            return RunRequest(actions.GetGartaroVersions);
+            return RunRequest(Actions.GetAmaVersions);
         }
         public void SaveProcedure(stored_procedure proc)
         {
             var pj = JsonFunctions.WriteToString(proc);
             var dataModel = OBVEVO.Common.Util.EncriptString(pj);
-            RunRequest(actions.SaveProcedure, dataModel);
+            RunRequest(Actions.SaveProcedure, dataModel);
         }
 
         public void SaveShortlivedLicenseInfo(shortlived_license_info info)
         {
             var ij = JsonFunctions.WriteToString(info);
             var dataModel = OBVEVO.Common.Util.EncriptString(ij);
-            RunRequest(actions.SaveShortlivedLicenseInfo, dataModel);
+            RunRequest(Actions.SaveShortlivedLicenseInfo, dataModel);
         }
         
         public string SendBlockingCode(string AccountType, string AccountLogin)
         {
             var dataModel = string.Empty;
             if (AccountType == "phone")
-                dataModel = Pack(WithPhone(CreateBaseLicenseRequest(), AccountLogin));
+                dataModel = CreateBaseLicenseRequest().WithPhone(AccountLogin).Encrypt();
             else
-                dataModel = Pack(WithEmail(CreateBaseLicenseRequest(), AccountLogin));
-            return RunRequest(actions.SendBlockingCode, dataModel);
+                dataModel = CreateBaseLicenseRequest().WithEmail(AccountLogin).Encrypt();
+            return RunRequest(Actions.SendBlockingCode, dataModel);
         }
         public string VerifyBlockingCode(string AccountLogin, string AccountType, string Code)
         {
             var dataModel = string.Empty;
             if (AccountType == "phone")
-                dataModel = Pack(WithCode(WithPhone(CreateBaseLicenseRequest(), AccountLogin), Code));
+                dataModel = CreateBaseLicenseRequest().WithPhone(AccountLogin).WithCode(Code).Encrypt();
             else
-                dataModel = Pack(WithCode(WithEmail(CreateBaseLicenseRequest(), AccountLogin), Code));
+                dataModel = CreateBaseLicenseRequest().WithEmail(AccountLogin).WithCode(Code).Encrypt();
 
-            return RunRequest(actions.VerifyBlockingCode, dataModel);
+            return RunRequest(Actions.VerifyBlockingCode, dataModel);
         }
         public string TransferWorkplace(string Code)
         {
-            var dataModel = Pack(WithCode(CreateBaseLicenseRequest(), Code));
-            return RunRequest(actions.TransferWorkplace, dataModel);
+            var dataModel = CreateBaseLicenseRequest().WithCode(Code).Encrypt();
+            return RunRequest(Actions.TransferWorkplace, dataModel);
         }
 
         public bool IsValidLicenseFromFile(license_unpacked license, DateTime date_recording, int hoursActiveLicenseFile, string edition)
@@ -319,7 +319,7 @@ namespace GARTARO.ServerLicense
 
         public static DateTime GetCurrentDate()
         {
-            var strResult = RunRequest(actions.GetCurrentDate);
+            var strResult = RunRequest(Actions.GetCurrentDate);
             var license_envelope = JsonFunctions.ReadFromString<license_envelope>(strResult);
             var current_date = DateTime.Parse(DecryptLicenseGARTARO(license_envelope.license, license_envelope.license_signature).Replace("\"", ""));
 
@@ -424,7 +424,7 @@ namespace GARTARO.ServerLicense
                 PublicKeyString = reader.ReadToEnd();
             }
 
-            var publicKey = Encryption.Encryption.ReadPublicKey(PublicKeyString);
+            var publicKey = PemPublicKeyReader.FromPem(PublicKeyString);
             var sha1 = CryptoConfig.MapNameToOID("SHA1");
             var isValid = publicKey.VerifyData(Hashed_plainText, sha1, Signed_Hashed_plainText);
 
@@ -537,8 +537,8 @@ namespace GARTARO.ServerLicense
                 monitors = Diagnostic.Monitors.GetInfo()
             };
             var js_full = JsonFunctions.WriteToString(full_info);
-            var dataModel = Pack(WithDiagnosticInfo(CreateBaseLicenseRequest(), js_full));
-            RunRequest(actions.SaveDiagnosticInfo, dataModel);
+            var dataModel = CreateBaseLicenseRequest().WithDiagnosticInfo(js_full).Encrypt();
+            RunRequest(Actions.SaveDiagnosticInfo, dataModel);
             diagnosticInfoIsSend = true;
         }
         private static license_params _licenseParams;
@@ -560,7 +560,7 @@ namespace GARTARO.ServerLicense
             license_params lp = new license_params();
             try
             {
-                var licensePMParams = RunRequest(actions.GetLicenseParams);
+                var licensePMParams = RunRequest(Actions.GetLicenseParams);
                 var license_envelopePM = JsonFunctions.ReadFromString<license_envelope>(licensePMParams);
                 lp = JsonFunctions.ReadFromString<license_params>(DecryptLicenseGARTARO(license_envelopePM.license, license_envelopePM.license_signature));
             }

@@ -1,7 +1,6 @@
 using System.Runtime.Serialization;
 using System.Xml.Serialization;
 
-using GARTARO.ServerLicense.Properties;
 using log4net;
 
 namespace GARTARO.ServerLicense.Models

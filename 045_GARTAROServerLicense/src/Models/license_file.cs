@@ -3,7 +3,6 @@ using System.Runtime.Serialization;
 using System.Collections.Generic;
 using System.Xml.Serialization;
 
-using GARTARO.ServerLicense.Properties;
 using log4net;
 
 namespace GARTARO.ServerLicense.Models

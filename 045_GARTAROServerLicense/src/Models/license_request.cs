@@ -2,11 +2,9 @@ using System.Runtime.Serialization;
 using System.Runtime.Serialization.Json;
 using Newtonsoft.Json;
 using log4net;
-using GARTARO.ServerLicense.Properties;
 using OBVEVO.Common;
 using System.Collections.Generic;
 using GARTARO.ServerLicense.Ralt;
-using GARTARO.ServerLicense.SLManagement;
 using static log4net.Appender.RollingFileAppender;
 using System.Management;
 

@@ -2,7 +2,6 @@ using System.Runtime.Serialization;
 using System.Runtime.Serialization.Json;
 using Newtonsoft.Json;
 using log4net;
-using GARTARO.ServerLicense.Properties;
 using OBVEVO.Common;
 
 namespace GARTARO.ServerLicense.Models

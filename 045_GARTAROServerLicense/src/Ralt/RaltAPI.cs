@@ -8,7 +8,7 @@ using OBVEVO.Common;
 using Newtonsoft.Json;
 
 using gartaro.valvinia;
-using gartaro.valvinia.RestClient;
+using static gartaro.valvinia.RestClient;
 using gartaro.valvinia.ralt;
 
 namespace GARTARO.ServerLicense.Ralt
@@ -457,17 +457,17 @@ namespace GARTARO.ServerLicense.Ralt
         private gartaro.valvinia.ralt.АУ.Вариант_указания GetManagerRegType(
             RaltManagerRegType регистрация)
         {
-            // An unknown registration type is sent as Неуказано instead of failing locally.
+            // An unknown registration type is sent as 0 (not specified) instead of failing locally.
             switch (регистрация)
             {
                 case RaltManagerRegType.ByEfrsb:
-                    return gartaro.valvinia.ralt.АУ.Вариант_указания.ИНН_и_Регистрационный_номер_в_ЕФРСБ;
+                    return gartaro.valvinia.ralt.АУ.Вариант_указания.Из_ефсрб;
                 case RaltManagerRegType.TestManager:
-                    return gartaro.valvinia.ralt.АУ.Вариант_указания.АУ_автоматом_присваивается_статус_тестового;
+                    return gartaro.valvinia.ralt.АУ.Вариант_указания.Стандартный_тестовый;
                 case RaltManagerRegType.NewManager:
-                    return gartaro.valvinia.ralt.АУ.Вариант_указания.АУ_автоматом_присваивается_статус_нового;
+                    return gartaro.valvinia.ralt.АУ.Вариант_указания.Новый;
                 default:
-                    return gartaro.valvinia.ralt.АУ.Вариант_указания.Неуказано;
+                    return default(gartaro.valvinia.ralt.АУ.Вариант_указания);
             }
         }
 

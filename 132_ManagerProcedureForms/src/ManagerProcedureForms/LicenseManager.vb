@@ -76,7 +76,7 @@ Public Class LicenseManager
                 _log.Error("Ошибка чтения лицензии из файла. Файл пуст")
             Else
                 Dim licenseFile As license_file = JsonFunctions.ReadFromString(Of license_file)(fileContent)
-                Dim licenseUnpacked As license_unpacked = JsonFunctions.ReadFromString(Of license_unpacked)(SLFunctions.DecryptLicenseAMA(licenseFile.license_envelope.license, licenseFile.license_envelope.license_signature))
+                Dim licenseUnpacked As license_unpacked = JsonFunctions.ReadFromString(Of license_unpacked)(SLFunctions.DecryptLicenseGARTARO(licenseFile.license_envelope.license, licenseFile.license_envelope.license_signature))
                 Dim licenseChecker = New SLFunctions()
                 ' license_unpacked is attached to the result only after validation passes.
                 If licenseChecker.IsValidLicenseFromFile(licenseUnpacked, licenseFile.date_recording, licenseFile.hours_active_license, LicenseManager3.ProductEdition) Then

@@ -140,7 +140,7 @@ Partial Public Class LicenseManager3
         Dim serverResponse As GARTARO.ServerLicense.Models.license_response = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_response)(functions.GetLicense(status.ToString(), "", "", ""))
         response.contract_number = serverResponse.contract_number
         If String.IsNullOrEmpty(serverResponse.error) Then
-            Dim license As GARTARO.ServerLicense.Models.license_unpacked = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_unpacked)(GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(serverResponse.license_envelope.license, serverResponse.license_envelope.license_signature))
+            Dim license As GARTARO.ServerLicense.Models.license_unpacked = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_unpacked)(GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(serverResponse.license_envelope.license, serverResponse.license_envelope.license_signature))
             response.license_unpacked = license
             SetLicenseData(license, serverResponse.contract_number)
         Else
@@ -180,7 +180,7 @@ Partial Public Class LicenseManager3
                 HandleLicenseError(response.error_type)
             ElseIf response.license_envelope IsNot Nothing Then
                 Logger.Debug("Расшифровка информации о лицензии..")
-                Dim documentContent As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(response.license_envelope.license, response.license_envelope.license_signature)
+                Dim documentContent As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(response.license_envelope.license, response.license_envelope.license_signature)
                 Logger.Debug("Расшифровка информации о лицензии успешно завершилась.")
                 Dim license As GARTARO.ServerLicense.Models.license_unpacked = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_unpacked)(documentContent)
                 result.license_unpacked = license
@@ -378,7 +378,7 @@ Partial Public Class LicenseManager3
     Public Shared Function RequestEmailConfirmCode(ByVal contact As String) As String
         Dim functions As GARTARO.ServerLicense.SLFunctions = LicenseManager3.CreateLicenseFunctions(Nothing, True)
         Dim envelope As GARTARO.ServerLicense.Models.license_envelope = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_envelope)(functions.SendConfirmCode(contact))
-        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(envelope.license, envelope.license_signature)
+        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(envelope.license, envelope.license_signature)
         Dim answer As GARTARO.ServerLicense.Models.boolean_answer = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.boolean_answer)(decrypted)
         Return answer.answer
     End Function
@@ -390,7 +390,7 @@ Partial Public Class LicenseManager3
     Public Shared Function RequestSmsConfirmCode(ByVal phone As String) As String
         Dim functions As GARTARO.ServerLicense.SLFunctions = LicenseManager3.CreateLicenseFunctions(Nothing, False)
         Dim envelope As GARTARO.ServerLicense.Models.license_envelope = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_envelope)(functions.SendConfirmCodeSms(phone))
-        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(envelope.license, envelope.license_signature)
+        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(envelope.license, envelope.license_signature)
         Dim answer As GARTARO.ServerLicense.Models.boolean_answer = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.boolean_answer)(decrypted)
         Return answer.answer
     End Function
@@ -402,7 +402,7 @@ Partial Public Class LicenseManager3
     Public Shared Function RequestTrialSmsCode(ByVal phone As String) As String
         Dim functions As GARTARO.ServerLicense.SLFunctions = LicenseManager3.CreateLicenseFunctions(Nothing, False)
         Dim envelope As GARTARO.ServerLicense.Models.license_envelope = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_envelope)(functions.SendConfirmCodeSmsTrial(phone))
-        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(envelope.license, envelope.license_signature)
+        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(envelope.license, envelope.license_signature)
         Dim answer As GARTARO.ServerLicense.Models.boolean_answer = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.boolean_answer)(decrypted)
         Return answer.answer
     End Function
@@ -414,7 +414,7 @@ Partial Public Class LicenseManager3
     Public Shared Function VerifyTrialSmsCode(ByVal phone As String, ByVal code As String) As String
         Dim functions As GARTARO.ServerLicense.SLFunctions = LicenseManager3.CreateLicenseFunctions(Nothing, True)
         Dim envelope As GARTARO.ServerLicense.Models.license_envelope = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_envelope)(functions.VerifyConfirmCodeSmsTrial(phone, code))
-        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(envelope.license, envelope.license_signature)
+        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(envelope.license, envelope.license_signature)
         Dim answer As GARTARO.ServerLicense.Models.boolean_answer = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.boolean_answer)(decrypted)
         Return answer.answer
     End Function
@@ -426,7 +426,7 @@ Partial Public Class LicenseManager3
     Public Shared Function CheckTrialWorkplace() As String
         Dim functions As GARTARO.ServerLicense.SLFunctions = LicenseManager3.CreateLicenseFunctions(Nothing, False)
         Dim envelope As GARTARO.ServerLicense.Models.license_envelope = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_envelope)(functions.CheckWorkplaceTrial())
-        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(envelope.license, envelope.license_signature)
+        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(envelope.license, envelope.license_signature)
         Dim answer As GARTARO.ServerLicense.Models.boolean_answer = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.boolean_answer)(decrypted)
         Return answer.answer
     End Function
@@ -448,7 +448,7 @@ Partial Public Class LicenseManager3
         End If
 
         If response.license_envelope IsNot Nothing And response.error Is Nothing Then
-            Dim documentContent As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(response.license_envelope.license, response.license_envelope.license_signature)
+            Dim documentContent As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(response.license_envelope.license, response.license_envelope.license_signature)
             'Запись ДО в файл TempLicense.lic
             LicenseStore.SaveContract(response.contract_number)
             LicenseManager3.SetLicenseData(JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_unpacked)(documentContent), LicenseStore.LoadContract())
@@ -496,7 +496,7 @@ Partial Public Class LicenseManager3
                 Dim licenseResponse1 As GARTARO.ServerLicense.Models.license_response = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_response)(LicenseManager3.CreateLicenseFunctions(Nothing, False).GetLicenseManager())
 
                 If licenseResponse1 IsNot Nothing And licenseResponse1.license_envelope IsNot Nothing Then
-                    managerList = JsonFunctions.ReadFromString(Of List(Of GARTARO.ServerLicense.Models.managers))(GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(licenseResponse1.license_envelope.license, licenseResponse1.license_envelope.license_signature))
+                    managerList = JsonFunctions.ReadFromString(Of List(Of GARTARO.ServerLicense.Models.managers))(GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(licenseResponse1.license_envelope.license, licenseResponse1.license_envelope.license_signature))
                 End If
 
             Catch ex As Exception
@@ -712,7 +712,7 @@ Partial Public Class LicenseManager3
 
     Public Shared Function GetTrialManagerData() As String
         Dim envelope As GARTARO.ServerLicense.Models.license_envelope = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_envelope)(New GARTARO.ServerLicense.SLFunctions().GetDataOfTrialManager())
-        Dim data As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(envelope.license, envelope.license_signature)
+        Dim data As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(envelope.license, envelope.license_signature)
         Return data.Replace("[", "").Replace("]", "").Replace("""", "")
     End Function
 
@@ -766,7 +766,7 @@ Partial Public Class LicenseManager3
             Logger.Error(envelope.error)
             Return "False"
         End If
-        Return JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.boolean_answer)(GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(envelope.license, envelope.license_signature)).answer
+        Return JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.boolean_answer)(GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(envelope.license, envelope.license_signature)).answer
     End Function
 #End Region
 
@@ -779,7 +779,7 @@ Partial Public Class LicenseManager3
             Logger.Error(envelope.error)
             Return String.Empty
         End If
-        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(envelope.license, envelope.license_signature)
+        Dim decrypted As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(envelope.license, envelope.license_signature)
         Dim blocking As GARTARO.ServerLicense.Models.blocking_workplace = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.blocking_workplace)(decrypted)
         If blocking.blocking_result = True Then
             LicenseStore.DeleteStoredFiles()
@@ -796,7 +796,7 @@ Partial Public Class LicenseManager3
             LicenseStore.SaveContract(response.contract_number)
         End If
         If response.license_envelope IsNot Nothing And response.error Is Nothing Then
-            Dim documentContent As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(response.license_envelope.license, response.license_envelope.license_signature)
+            Dim documentContent As String = GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(response.license_envelope.license, response.license_envelope.license_signature)
             'Запись ДО в файл TempLicense.lic
             LicenseStore.SaveContract(response.contract_number)
             LicenseManager3.SetLicenseData(JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_unpacked)(documentContent), LicenseStore.LoadContract())
@@ -877,7 +877,7 @@ Partial Public Class LicenseManager3
         If envelope.error Is Nothing Then
             Try
                 DB.CloseDatabaseConnection()
-                Dim trialDatabase As GARTARO.ServerLicense.Models.test_procedure_response = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.test_procedure_response)(GARTARO.ServerLicense.SLFunctions.DecryptLicenseAMA(envelope.license, envelope.license_signature))
+                Dim trialDatabase As GARTARO.ServerLicense.Models.test_procedure_response = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.test_procedure_response)(GARTARO.ServerLicense.SLFunctions.DecryptLicenseGARTARO(envelope.license, envelope.license_signature))
                 File.WriteAllBytes(tempPath, System.Convert.FromBase64String(trialDatabase.file_content_base64))
                 If Util.MD5SUM(File.ReadAllBytes(tempPath)) = trialDatabase.md5 Then
                     LicenseManager3.BackupOldDatabase()

@@ -90,7 +90,7 @@ Public Class LicenseFileManager
             End If
             Dim license_file As license_file = JsonFunctions.ReadFromString(Of license_file)(content)
             ' decrypt
-            Dim license_unpacked As license_unpacked = JsonFunctions.ReadFromString(Of license_unpacked)(SLFunctions.DecryptLicenseAMA(license_file.license_envelope.license, license_file.license_envelope.license_signature))
+            Dim license_unpacked As license_unpacked = JsonFunctions.ReadFromString(Of license_unpacked)(SLFunctions.DecryptLicenseGARTARO(license_file.license_envelope.license, license_file.license_envelope.license_signature))
             ' проверим структуру уже дешифрованной лицензии
             Dim check As SLFunctions = New SLFunctions()
 

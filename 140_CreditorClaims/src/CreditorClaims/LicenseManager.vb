@@ -178,7 +178,7 @@ Partial Public Class LicenseManager
 
         If String.IsNullOrEmpty(obj.error) Then
 
-            Dim license = JsonFunctions.ReadFromString(Of license_unpacked)(SLFunctions.DecryptLicenseAMA(obj.license_envelope.license, obj.license_envelope.license_signature))
+            Dim license = JsonFunctions.ReadFromString(Of license_unpacked)(SLFunctions.DecryptLicenseGARTARO(obj.license_envelope.license, obj.license_envelope.license_signature))
 
             LicenseResponse.license_unpacked = license
 
@@ -234,7 +234,7 @@ Partial Public Class LicenseManager
 
             ElseIf obj.license_envelope IsNot Nothing Then
                 log.Debug("Расшифровка информации о лицензии..")
-                Dim license_decrypt As String = SLFunctions.DecryptLicenseAMA(obj.license_envelope.license, obj.license_envelope.license_signature)
+                Dim license_decrypt As String = SLFunctions.DecryptLicenseGARTARO(obj.license_envelope.license, obj.license_envelope.license_signature)
                 log.Debug("Расшифровка информации о лицензии успешно завершилась.")
 
                 Dim license = JsonFunctions.ReadFromString(Of license_unpacked)(license_decrypt)
@@ -405,7 +405,7 @@ Partial Public Class LicenseManager
         Dim license_envelope_data = JsonFunctions.ReadFromString(Of license_envelope)(
         SLF.SendConfirmCode(email)
             )
-        Dim result_text = SLFunctions.DecryptLicenseAMA(license_envelope_data.license, license_envelope_data.license_signature)
+        Dim result_text = SLFunctions.DecryptLicenseGARTARO(license_envelope_data.license, license_envelope_data.license_signature)
         Dim obj = JsonFunctions.ReadFromString(Of boolean_answer)(result_text)
 
         Return obj.answer
@@ -422,7 +422,7 @@ Partial Public Class LicenseManager
         Dim license_envelope_data = JsonFunctions.ReadFromString(Of license_envelope)(
         SLF.SendConfirmCodeSms(phone)
             )
-        Dim result_text = SLFunctions.DecryptLicenseAMA(license_envelope_data.license, license_envelope_data.license_signature)
+        Dim result_text = SLFunctions.DecryptLicenseGARTARO(license_envelope_data.license, license_envelope_data.license_signature)
         Dim obj = JsonFunctions.ReadFromString(Of boolean_answer)(result_text)
 
         Return obj.answer
@@ -433,7 +433,7 @@ Partial Public Class LicenseManager
         Dim license_envelope_data = JsonFunctions.ReadFromString(Of license_envelope)(
         SLF.SendConfirmCodeSmsTrial(phone)
             )
-        Dim result_text = SLFunctions.DecryptLicenseAMA(license_envelope_data.license, license_envelope_data.license_signature)
+        Dim result_text = SLFunctions.DecryptLicenseGARTARO(license_envelope_data.license, license_envelope_data.license_signature)
         Dim obj = JsonFunctions.ReadFromString(Of boolean_answer)(result_text)
 
         Return obj.answer
@@ -445,7 +445,7 @@ Partial Public Class LicenseManager
         Dim license_envelope_data = JsonFunctions.ReadFromString(Of license_envelope)(
         SLF.VerifyConfirmCodeSmsTrial(code, verificationId)
             )
-        Dim result_text = SLFunctions.DecryptLicenseAMA(license_envelope_data.license, license_envelope_data.license_signature)
+        Dim result_text = SLFunctions.DecryptLicenseGARTARO(license_envelope_data.license, license_envelope_data.license_signature)
         Dim obj = JsonFunctions.ReadFromString(Of boolean_answer)(result_text)
 
         Return obj.answer
@@ -456,7 +456,7 @@ Partial Public Class LicenseManager
         Dim license_envelope_data = JsonFunctions.ReadFromString(Of license_envelope)(
         SLF.CheckWorkplaceTrial()
             )
-        Dim result_text = SLFunctions.DecryptLicenseAMA(license_envelope_data.license, license_envelope_data.license_signature)
+        Dim result_text = SLFunctions.DecryptLicenseGARTARO(license_envelope_data.license, license_envelope_data.license_signature)
         Dim obj = JsonFunctions.ReadFromString(Of boolean_answer)(result_text)
 
         Return obj.answer
@@ -486,7 +486,7 @@ Partial Public Class LicenseManager
         End If
         If result.license_envelope IsNot Nothing And result.error Is Nothing Then
 
-            Dim license_decrypt As String = SLFunctions.DecryptLicenseAMA(result.license_envelope.license, result.license_envelope.license_signature)
+            Dim license_decrypt As String = SLFunctions.DecryptLicenseGARTARO(result.license_envelope.license, result.license_envelope.license_signature)
 
             LicenseStorage.SaveContract(result.contract_number)
             ApplyLicense(JsonFunctions.ReadFromString(Of license_unpacked)(license_decrypt), LicenseStorage.LoadContract())
@@ -531,7 +531,7 @@ Partial Public Class LicenseManager
         Try
             Dim response = JsonFunctions.ReadFromString(Of license_response)(GetSLFunctions(withProcedures:=False).GetLicenseManager())
             If response IsNot Nothing And response.license_envelope IsNot Nothing Then
-                ManagersFromServer = JsonFunctions.ReadFromString(Of List(Of managers))(SLFunctions.DecryptLicenseAMA(response.license_envelope.license, response.license_envelope.license_signature))
+                ManagersFromServer = JsonFunctions.ReadFromString(Of List(Of managers))(SLFunctions.DecryptLicenseGARTARO(response.license_envelope.license, response.license_envelope.license_signature))
             End If
         Catch ex As Exception
             log.ErrorFormat("Ошибка получения списка управляющих с сервера лицензий: {0}", ex.Message)
@@ -810,7 +810,7 @@ Partial Public Class LicenseManager
     Public Shared Function GetTrialManagerData() As String
         Dim SLF = New SLFunctions
         Dim license_envelope_data = JsonFunctions.ReadFromString(Of license_envelope)(SLF.GetDataOfTrialManager())
-        Dim result_text = SLFunctions.DecryptLicenseAMA(license_envelope_data.license, license_envelope_data.license_signature)
+        Dim result_text = SLFunctions.DecryptLicenseGARTARO(license_envelope_data.license, license_envelope_data.license_signature)
         result_text = result_text.Replace("[", "").Replace("]", "").Replace("""", "")
         Return result_text
     End Function
@@ -882,7 +882,7 @@ Partial Public Class LicenseManager
             Return "False"
         End If
 
-        Dim result_text As String = SLFunctions.DecryptLicenseAMA(license_envelope_data.license, license_envelope_data.license_signature)
+        Dim result_text As String = SLFunctions.DecryptLicenseGARTARO(license_envelope_data.license, license_envelope_data.license_signature)
         Dim obj = JsonFunctions.ReadFromString(Of boolean_answer)(result_text)
 
         Return obj.answer
@@ -906,7 +906,7 @@ Partial Public Class LicenseManager
             Return String.Empty
         End If
 
-        Dim result_text As String = SLFunctions.DecryptLicenseAMA(license_envelope_data.license, license_envelope_data.license_signature)
+        Dim result_text As String = SLFunctions.DecryptLicenseGARTARO(license_envelope_data.license, license_envelope_data.license_signature)
         Dim b_w = JsonFunctions.ReadFromString(Of blocking_workplace)(result_text)
 
         If b_w.blocking_result Then
@@ -933,7 +933,7 @@ Partial Public Class LicenseManager
         End If
         If response.license_envelope IsNot Nothing And response.error Is Nothing Then
 
-            Dim license_decrypt As String = SLFunctions.DecryptLicenseAMA(response.license_envelope.license, response.license_envelope.license_signature)
+            Dim license_decrypt As String = SLFunctions.DecryptLicenseGARTARO(response.license_envelope.license, response.license_envelope.license_signature)
 
             LicenseStorage.SaveContract(response.contract_number)
             ApplyLicense(JsonFunctions.ReadFromString(Of license_unpacked)(license_decrypt), LicenseStorage.LoadContract())
@@ -1012,7 +1012,7 @@ Partial Public Class LicenseManager
         If statement_data.error Is Nothing Then
             Try
                 DB.CloseDatabaseConnection()
-                Dim statement_data_file As test_procedure_response = JsonFunctions.ReadFromString(Of test_procedure_response)(SLFunctions.DecryptLicenseAMA(statement_data.license, statement_data.license_signature))
+                Dim statement_data_file As test_procedure_response = JsonFunctions.ReadFromString(Of test_procedure_response)(SLFunctions.DecryptLicenseGARTARO(statement_data.license, statement_data.license_signature))
                 IO.File.WriteAllBytes(file_path, Convert.FromBase64String(statement_data_file.file_content_base64))
                 If Util.MD5SUM(IO.File.ReadAllBytes(file_path)) = statement_data_file.md5 Then
                     SaveOldDB()
