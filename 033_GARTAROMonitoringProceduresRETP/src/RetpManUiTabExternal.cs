@@ -32,7 +32,7 @@ namespace GARTARO.MonitoringProcedures.RETP
         private static readonly object ajaxLockObj = new object();
 
         private Guid? _filterByManagerId = null;
-        private AmaEditions _amaEdition;
+        private GartaroEditions _amaEdition;
 
         public RetpManUiTabExternal(
             string token,
@@ -53,7 +53,7 @@ namespace GARTARO.MonitoringProcedures.RETP
                 bridge.GetCurrentUserId(),
                 bridge);
 
-            _amaEdition = bridge.IsEnterprise() ? AmaEditions.Enterprise : AmaEditions.Trial;
+            _amaEdition = bridge.IsEnterprise() ? GartaroEditions.Enterprise : GartaroEditions.Lite;
         }
 
         public string TabName => "Торги";
@@ -76,7 +76,7 @@ namespace GARTARO.MonitoringProcedures.RETP
                 // Enterprise without a manager filter sends every non-empty manager INN, and the
                 // first one replaces the tab's own manager INN. If there are none, the
                 // constructor's INN is kept.
-                if (_amaEdition == AmaEditions.Enterprise && !_filterByManagerId.HasValue)
+                if (_amaEdition == GartaroEditions.Enterprise && !_filterByManagerId.HasValue)
                 {
                     var managersInns = OBVEVO.Data.BO.ManagerBO.GetAllManagersInns()
                         .Where(i => !string.IsNullOrEmpty(i))

@@ -3,11 +3,8 @@
 using System;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
-using INSTRUCTIONLib;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
-using GARTARO.Common;
-using GARTARO.Common.Utils;
 using GARTARO.DBHelpers;
 using GARTARO.WebView2Adapter;
 

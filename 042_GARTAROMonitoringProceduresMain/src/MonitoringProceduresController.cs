@@ -36,9 +36,9 @@ namespace GARTARO.MonitoringProcedures.Main
             // from the bridge.
             Settings.LoadProceduresByClosed = ProceduresCloseTypes.All;
 
-            // Outside CentrArm the manager filter is fixed to the current user's manager; under
-            // CentrArm it stays null so all managers are shown.
-            if (Settings.GartaroEdition != GartaroEditions.CentrArm)
+            // Outside Enterprise the manager filter is fixed to the current user's manager; under
+            // Enterprise it stays null so all managers are shown.
+            if (Settings.GartaroEdition != GartaroEditions.Enterprise)
                 Settings.FilterByManagerId = _bridge.GetUserManager();
         }
 

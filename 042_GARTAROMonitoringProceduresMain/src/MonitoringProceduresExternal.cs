@@ -48,9 +48,9 @@ namespace GARTARO.MonitoringProcedures.Main
                 try
                 {
                     var vm = new MonitoringProceduresVM();
-                    // The manager list is shown only for CentrArm, matching the controller, which
+                    // The manager list is shown only for Enterprise, matching the controller, which
                     // fixes the filter for other editions.
-                    vm.showManagerList = _controller.Settings.GartaroEdition == GartaroEditions.CentrArm ? true : false;
+                    vm.showManagerList = _controller.Settings.GartaroEdition == GartaroEditions.Enterprise ? true : false;
                     vm.filterByManagerId = _controller.Settings.FilterByManagerId;
                     vm.showProcedures = MapFromProceduresCloseTypes(_controller.Settings.LoadProceduresByClosed);
                     vm.tabsPosition = _controller.Settings.TabsPosition;
@@ -215,7 +215,7 @@ namespace GARTARO.MonitoringProcedures.Main
                     _controller.Settings.TabsPosition = settings.tabsPosition;
                     _controller.UpdateTabsPosition(settings.tabsPosition);
 
-                    if (_controller.Settings.GartaroEdition == GartaroEditions.CentrArm) // Фильтр наиболее актуален только для ЦА.
+                    if (_controller.Settings.GartaroEdition == GartaroEditions.Enterprise) // Фильтр наиболее актуален только для ЦА.
                     {
                         _controller.Settings.FilterByManagerId = settings.filterManagerId;
                     }
@@ -274,7 +274,7 @@ namespace GARTARO.MonitoringProcedures.Main
         /// </summary>
         public void OnCheckFilterRadioButton()
         {
-            DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.PackageProcessingMonitoringProceduresFilterRadioButton);
+            DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.MonitoringProceduresRadioButtonChecked);
         }
 
         /// <summary>
@@ -282,7 +282,7 @@ namespace GARTARO.MonitoringProcedures.Main
         /// </summary>
         public void OnChangeValueFilterSelect2()
         {
-            DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.PackageProcessingMonitoringProceduresFilterSelect2);
+            DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.MonitoringProceduresOpenAnySelect2);
         }
 
         /// <summary>

@@ -33,7 +33,7 @@ namespace GARTARO.MonitoringProcedures.RSKS
         /// </summary>
         private ProcedureFilter _procedureFilter = new ProcedureFilter();
         private gartaro.mod.rsks.Module _module;
-        private AmaEditions _amaEdition;
+        private GartaroEditions _amaEdition;
 
         public KommersPubTabExternal(string token, string managerInn, string RSKS_baseUrl, IKommersantMessagesBridge kommersantMessagesBridge,
             IKommersPubBridge bridge,
@@ -81,7 +81,7 @@ namespace GARTARO.MonitoringProcedures.RSKS
 				var managers_inns = new[] { _managerInn };
 				// In the region edition with no manager filter, the address lists the tax numbers
 				// of all managers, skipping empty ones, rather than only the current one.
-				if (_amaEdition == AmaEditions.AMA_Region && !_procedureFilter.FilterByManagerId.HasValue)
+				if (_amaEdition == GartaroEditions.Enterprise && !_procedureFilter.FilterByManagerId.HasValue)
 				{
 					managers_inns = ManagerBO.GetAllManagersInns().Where(i => !string.IsNullOrEmpty(i)).ToArray();
 				}

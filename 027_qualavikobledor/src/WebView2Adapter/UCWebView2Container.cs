@@ -53,6 +53,7 @@ namespace GARTARO.WebView2Adapter
 
         private readonly WebView2RecreationHelper _recreationHelper = new WebView2RecreationHelper();
         private Dictionary<string, FrameWorker> _framesByNames = new Dictionary<string, FrameWorker>();
+        private readonly List<string> _webResourceFilters = new List<string>();
 
         private IContainer components;
         private Microsoft.Web.WebView2.WinForms.WebView2 webViewBrowser;
@@ -323,7 +324,23 @@ namespace GARTARO.WebView2Adapter
         /// Создан новый фрейм браузера
         /// </summary>
         public event Action<FrameWorker> FrameCreated;
+
+        /// <summary>
+        /// Перехвачен запрос, адрес которого подходит под фильтр AddWebResourceRequestedFilter
+        /// </summary>
+        public event EventHandler<WebResourceRequestedEventArgs> WebResourceRequested;
         #endregion
+
+        /// <summary>
+        /// Requests of any kind whose URI matches the pattern are raised as WebResourceRequested.
+        /// The pattern is kept, so a browser created later (or after a crash) gets it too.
+        /// </summary>
+        public void AddWebResourceRequestedFilter(string uriPattern)
+        {
+            _webResourceFilters.Add(uriPattern);
+            if (CoreWebView2Available)
+                webViewBrowser.CoreWebView2.AddWebResourceRequestedFilter(uriPattern, CoreWebView2WebResourceContext.All);
+        }
 
         /// <summary>
         /// Конструктор
@@ -610,6 +627,9 @@ namespace GARTARO.WebView2Adapter
 
             webViewBrowser.CoreWebView2.FrameCreated += CoreWebView2_FrameCreated;
 
+            foreach (var uriPattern in _webResourceFilters)
+                webViewBrowser.CoreWebView2.AddWebResourceRequestedFilter(uriPattern, CoreWebView2WebResourceContext.All);
+
             // The process id is kept so that Dispose can wait for this browser process to exit
             // before deleting the user data folder.
             _browserProcessID = webViewBrowser.CoreWebView2.BrowserProcessId;
@@ -652,6 +672,29 @@ namespace GARTARO.WebView2Adapter
             // a path or query string; matching requests get an empty 404 response.
             if (e.Request.Uri.Contains("doubleclick.net"))
                 e.Response = webViewBrowser.CoreWebView2.Environment.CreateWebResourceResponse(null, 404, "Not found", null);
+            else if (WebResourceRequested != null)
+            {
+                string postData = null;
+                if (e.Request.Content != null)
+                    using (var reader = new StreamReader(e.Request.Content))
+                        postData = reader.ReadToEnd();
+                WebResourceRequested(this, new WebResourceRequestedEventArgs(e.Request.Uri, e.Request.Method, postData,
+                    response => e.Response = CreateWebResourceResponse(response), () => e.GetDeferral()));
+            }
+        }
+
+        /// <summary>
+        /// The wrapper's response as the browser's one: bytes (or the UTF-8 text), status, content type and headers.
+        /// </summary>
+        private CoreWebView2WebResourceResponse CreateWebResourceResponse(WebResourceResponse response)
+        {
+            var headers = "Content-Type: " + response.ContentType;
+            if (!string.IsNullOrEmpty(response.ContentDisposition))
+                headers += "\r\nContent-Disposition: " + response.ContentDisposition;
+            foreach (var header in response.Headers)
+                headers += "\r\n" + header.Key + ": " + header.Value;
+            var content = new MemoryStream(response.ContentBytes ?? System.Text.Encoding.UTF8.GetBytes(response.Content ?? string.Empty));
+            return webViewBrowser.CoreWebView2.Environment.CreateWebResourceResponse(content, response.StatusCode, response.StatusText, headers);
         }
 
         /// <summary>

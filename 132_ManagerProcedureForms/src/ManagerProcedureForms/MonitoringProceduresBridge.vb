@@ -28,7 +28,7 @@ Public Class MonitoringProceduresBridge
         End If
     End Sub
 
-    Public Function GetAmaEdition() As String Implements GARTARO.MonitoringProcedures.Main.IMonitoringProceduresBridge.GetAmaEdition
+    Public Function GetAmaEdition() As String Implements GARTARO.MonitoringProcedures.Main.IMonitoringProceduresBridge.GetGartaroEdition
         Return AmaState.ProductEdition
     End Function
 

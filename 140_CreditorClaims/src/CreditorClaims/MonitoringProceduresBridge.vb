@@ -36,7 +36,7 @@ Namespace CreditorClaims
             End If
         End Sub
 
-        Public Function GetAmaEdition() As String Implements IMonitoringProceduresBridge.GetAmaEdition
+        Public Function GetAmaEdition() As String Implements IMonitoringProceduresBridge.GetGartaroEdition
             Return WorkspaceState.ProductEdition
         End Function
 
