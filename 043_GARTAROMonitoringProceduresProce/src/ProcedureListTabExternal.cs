@@ -154,7 +154,7 @@ namespace GARTARO.MonitoringProcedures.ProcedureList
         {
             // Records only that a procedure was opened from the menu; no procedure data goes with
             // it.
-            Interop.Datamart.DMStatisticSender.Instance.SendStatistic("", "", "", Interop.Datamart.DMStatisticSections.ManprocFormOpenManprocByInterface);
+            Interop.Datamart.DMStatisticSender.Instance.SendStatistic("", "", "", Interop.Datamart.DMStatisticSections.MonitoringProceduresOpenProcedureByMenu);
         }
 
         /// <summary>
@@ -277,21 +277,21 @@ namespace GARTARO.MonitoringProcedures.ProcedureList
 
             // Для корректной сортировки
             if (dbQuery.SortByProcedureStart == SortOrder.None && dbQuery.SortByNextSessionDate == SortOrder.None)
-                dbQuery.SortByProcedureName = SortOrder.Asc;
+                dbQuery.SortByProcedureName = SortOrder.Ascending;
 
             return dbQuery;
         }
 
-        private DataModels.ProceduresCloseTypes MapFromProceduresCloseTypes(Seed.ProceduresCloseTypes pCloseType)
+        private Seed.ProceduresCloseTypes MapFromProceduresCloseTypes(Seed.ProceduresCloseTypes pCloseType)
         {
             switch(pCloseType)
             {
                 case Seed.ProceduresCloseTypes.All:
-                    return DataModels.ProceduresCloseTypes.All;
+                    return Seed.ProceduresCloseTypes.All;
                 case Seed.ProceduresCloseTypes.OnlyOpen:
-                    return DataModels.ProceduresCloseTypes.OnlyOpen;
+                    return Seed.ProceduresCloseTypes.OnlyOpen;
                 case Seed.ProceduresCloseTypes.OnlyClosed:
-                    return DataModels.ProceduresCloseTypes.OnlyClosed;
+                    return Seed.ProceduresCloseTypes.OnlyClosed;
                 default:
                     // A new settings value must be mapped here, or every list load faults.
                     throw new NotSupportedException("Данное значение не поддерживается");

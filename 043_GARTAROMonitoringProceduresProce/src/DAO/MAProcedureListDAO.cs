@@ -454,7 +454,7 @@ namespace GARTARO.MonitoringProcedures.ProcedureList.DAO
                 if (sb.Length > 0) sb.Append("AND ");
                 sb.Append("MP.closed = @closed ");
                 // Only Open and Closed get here; Closed maps to true, every other value to false.
-                var closed = query.ShowProcedures == ProceduresCloseTypes.Closed;
+                var closed = query.ShowProcedures == ProceduresCloseTypes.OnlyClosed;
                 if (addCmdParameters)
                 {
                     DBCommandsHelper.AddParameterWithValue(cmd, "@closed", DbType.Boolean, closed);

@@ -319,7 +319,7 @@ namespace GARTARO.MonitoringProcedures.ProcedureList.DAO
             {
                 if (sb.Length > 0) sb.Append("AND ");
                 sb.Append("MP.closed = @closed ");
-                var closed = query.ShowProcedures == ProceduresCloseTypes.Closed;
+                var closed = query.ShowProcedures == ProceduresCloseTypes.OnlyClosed;
                 DBCommandsHelper.AddParameterWithValue(cmd, "@closed", DbType.Boolean, closed);
             }
 
