@@ -120,7 +120,7 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure
         /// </summary>
         private void UpdateFilterBySettings(QueryInfo queryInfo = null)
         {
-            (queryInfo == null ? QueryModel : queryInfo).FilterModel.Merge(_settings);
+            (queryInfo == null ? QueryModel : queryInfo).FilterModel.Merge<FilterModel>(_settings);
         }
 
         private void SendTabInitStatistic()

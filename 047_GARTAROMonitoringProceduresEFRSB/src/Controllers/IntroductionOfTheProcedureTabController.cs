@@ -37,7 +37,7 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Controll
                 case "PG":
                     // An existing MADAO also passes this check, so after switching from MA to PG
                     // the Access DAO would stay cached.
-                    return _dao is BaseDAO;
+                    return _dao is DAO.BaseDAO;
                 default:
                     return false;
             }
@@ -50,7 +50,7 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Controll
                 case "MA":
                     return new MADAO();
                 case "PG":
-                    return new BaseDAO();
+                    return new DAO.BaseDAO();
                 default:
                     // Any connection type other than MA or PG is rejected here.
                     throw new NotSupportedException();

@@ -142,7 +142,7 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.DAO
                 }
             }
 
-            if (query.FilterModel.PublicationFilter != PublicationFilterType.All)
+            if (query.FilterModel.PublicationFilter != PublicationFilterType.None)
             {
                 // A notice counts as published only when both number and date are set.
                 if (query.FilterModel.PublicationFilter == PublicationFilterType.NotPublished)
@@ -190,9 +190,9 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.DAO
         }
 
         /// <summary>
-        /// Any value other than Asc gives DESC; None is filtered out before this is called.
+        /// Any value other than Ascending gives DESC; None is filtered out before this is called.
         /// </summary>
-        public static string GetSortText(SortOrder sort) => sort == SortOrder.Asc ? "ASC" : "DESC";
+        public static string GetSortText(SortOrder sort) => sort == SortOrder.Ascending ? "ASC" : "DESC";
 
         public static void AddSort(StringBuilder sb, SortOrder sort, string str)
         {
