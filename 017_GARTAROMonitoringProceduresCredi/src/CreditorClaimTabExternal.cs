@@ -57,7 +57,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
             _form = formMonitoringProcedures;
             _settings = settings;
             UpdateFilterBySettings();
-            _bridge.DoSendStatistic(DMStatisticSections.IDENTIFIER_StatViewingRequirements.ToString());
+            _bridge.DoSendStatistic(DMStatisticSections.MonitoringProceduresCreditorClaimTabOpen.ToString());
         }
 
         /// <summary>
@@ -72,7 +72,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
             _executor.ExecuteVoidScriptAsync(script);
         }
 
-        private void UpdateFilterBySettings() => QueryModel.FilterModel.Merge(_settings);
+        private void UpdateFilterBySettings() => QueryModel.FilterModel.Merge<CreditorClaimFilterModel>(_settings);
 
         /// <summary>
         /// Starts the work on the thread pool and returns the task id at once. The page matches the
@@ -141,7 +141,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
                 () =>
                 {
                     var query = JsonConvert.DeserializeObject<QueryInfo>(json);
-                    query.FilterModel.Merge(_settings);
+                    query.FilterModel.Merge<CreditorClaimFilterModel>(_settings);
                     var count = CreditorClaimTabController.GetCountAboutReceiving(query);
                     return JsonConvert.SerializeObject(count);
                 }
@@ -155,7 +155,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
                 () =>
                 {
                     var query = JsonConvert.DeserializeObject<QueryInfo>(json);
-                    query.FilterModel.Merge(_settings);
+                    query.FilterModel.Merge<CreditorClaimFilterModel>(_settings);
                     var count = CreditorClaimTabController.GetCountAboutInclusion(query);
                     return JsonConvert.SerializeObject(count);
                 }
@@ -172,7 +172,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
             (
                 () =>
                 {
-                    _bridge.DoSendStatistic(DMStatisticSections.IDENTIFIER_StatViewingCreditorsDetails.ToString());
+                    _bridge.DoSendStatistic(DMStatisticSections.MonitoringProceduresCreditorClaimOpenClaimProps.ToString());
                     var item = JsonConvert.DeserializeObject<TabItemInfo>(json);
                     var isUpdated = (bool)_form.Invoke(new Func<bool>(() => _bridge.OpenClaimProps(item, _form)));
                     return JsonConvert.SerializeObject(isUpdated);
@@ -186,9 +186,9 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
             (
                 () =>
                 {
-                    _bridge.DoSendStatistic(DMStatisticSections.IDENTIFIER_StatSetMessageAboutClaim.ToString());
+                    _bridge.DoSendStatistic(DMStatisticSections.MonitoringProceduresCreditorClaimAboutReceiving.ToString());
                     var query = JsonConvert.DeserializeObject<QueryInfo>(json);
-                    query.FilterModel.Merge(_settings);
+                    query.FilterModel.Merge<CreditorClaimFilterModel>(_settings);
                     var isUpdated = (bool)_form.Invoke(new Func<bool>(() => _bridge.AboutReceiving(query, _form)));
                     return JsonConvert.SerializeObject(isUpdated);
                 }
@@ -205,7 +205,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
             (
                 () =>
                 {
-                    _bridge.DoSendStatistic(DMStatisticSections.IDENTIFIER_StatRegistryCancelReview.ToString());
+                    _bridge.DoSendStatistic(DMStatisticSections.MonitoringProceduresCreditorClaimOpenRevocationMark.ToString());
                     var item = JsonConvert.DeserializeObject<TabItemInfo>(json);
                     var selectedId = _bridge.OpenRevocationMark(item.Claim.ClaimId, _form);
                     if (selectedId == null || selectedId == item.Claim.ClaimReviewSent) return string.Empty;
@@ -221,9 +221,9 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
             (
                 () =>
                 {
-                    _bridge.DoSendStatistic(DMStatisticSections.IDENTIFIER_StatSetMessageAboutInclusion.ToString());
+                    _bridge.DoSendStatistic(DMStatisticSections.MonitoringProceduresCreditorClaimAboutInclusion.ToString());
                     var query = JsonConvert.DeserializeObject<QueryInfo>(json);
-                    query.FilterModel.Merge(_settings);
+                    query.FilterModel.Merge<CreditorClaimFilterModel>(_settings);
                     var isUpdated = (bool)_form.Invoke(new Func<bool>(() => _bridge.AboutInclusion(query, _form)));
                     return JsonConvert.SerializeObject(isUpdated);
                 }
@@ -240,7 +240,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
             (
                 () =>
                 {
-                    _bridge.DoSendStatistic(DMStatisticSections.IDENTIFIER_StatSetDenyRegistrationOfClaim.ToString());
+                    _bridge.DoSendStatistic(DMStatisticSections.MonitoringProceduresCreditorClaimDeniedInclusionInRegister.ToString());
                     var item = JsonConvert.DeserializeObject<TabItemInfo>(json);
                     var res = _bridge.OkCancel(CreditorClaimTabController.GetDeniedInclusionInRegisterText(), _form);
                     if (res) CreditorClaimTabController.SetDeniedInclusionInRegister(item.Claim.ClaimId);

@@ -138,7 +138,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim.DAO
             if (query.FilterModel.ShowProcedures != ProceduresCloseTypes.All)
             {
                 sb.AppendWithAnd("MP.closed = @closed");
-                DBCommandsHelper.AddParameterWithValue(cmd, "@closed", DbType.Boolean, query.FilterModel.ShowProcedures == ProceduresCloseTypes.Closed);
+                DBCommandsHelper.AddParameterWithValue(cmd, "@closed", DbType.Boolean, query.FilterModel.ShowProcedures == ProceduresCloseTypes.OnlyClosed);
             }
             return sb;
         }

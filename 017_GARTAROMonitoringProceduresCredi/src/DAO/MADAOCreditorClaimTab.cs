@@ -93,7 +93,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim.DAO
                 DBCommandsHelper.AddParameterWithValue(cmd, "@c_fullname", DbType.String, "%" + query.FilterModel.CreditorFilter.FixMaSqlLikeString() + "%");
             }
 
-            if (query.FilterModel.ReceivingCreditorDemandFilter != ReceivingCreditorDemandFilterType.All)
+            if (query.FilterModel.ReceivingCreditorDemandFilter != ReceivingCreditorDemandFilterType.None)
             {
                 // A notice counts as published only when it has both a number and a date; missing
                 // either one counts as not published.
@@ -103,15 +103,15 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim.DAO
                     s.AppendWithAnd("(ED25.message_number IS NOT NULL AND ED25.message_date IS NOT NULL)");
             }
 
-            if (query.FilterModel.ClaimReviewSentFilter != ClaimReviewSentFilterType.All)
+            if (query.FilterModel.ClaimReviewSentFilter != OBVEVO.Domain.CreditorClaim.ClaimReviewSent.None)
             {
                 // The enum's integer value is placed straight into the SQL, so each
-                // ClaimReviewSentFilterType value other than All must equal a stored review_sent
+                // ClaimReviewSent value other than None must equal a stored review_sent
                 // code.
                 s.AppendWithAnd(string.Format("CC.review_sent = {0}", (int)query.FilterModel.ClaimReviewSentFilter));
             }
 
-            if (query.FilterModel.CreditorsDemandRegisteredFilter != CreditorsDemandRegisteredFilterType.All)
+            if (query.FilterModel.CreditorsDemandRegisteredFilter != CreditorsDemandRegisteredFilterType.None)
             {
                 switch (query.FilterModel.CreditorsDemandRegisteredFilter)
                 {

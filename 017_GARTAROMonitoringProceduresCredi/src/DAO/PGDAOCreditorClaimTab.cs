@@ -6,7 +6,6 @@ using GARTARO.DBHelpers;
 using GARTARO.MonitoringProcedures.CreditorClaim.Controllers;
 using GARTARO.MonitoringProcedures.CreditorClaim.Exntensions;
 using GARTARO.MonitoringProcedures.CreditorClaim.Models;
-using GARTARO.MonitoringProcedures.CreditorClaim.Sort;
 
 namespace GARTARO.MonitoringProcedures.CreditorClaim.DAO
 {
@@ -81,7 +80,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim.DAO
                     result.AppendWithAnd($@"(ED25.message_number IS NOT NULL AND ED25.message_date IS NOT NULL)");
             }
 
-            if (query.FilterModel.ClaimReviewSentFilter != ClaimReviewSentFilterType.None)
+            if (query.FilterModel.ClaimReviewSentFilter != OBVEVO.Domain.CreditorClaim.ClaimReviewSent.None)
             {
                 // The enum value is written into the SQL as a number, so the filter values must
                 // equal the stored review_sent codes.
