@@ -86,7 +86,7 @@ namespace GARTARO.MonitoringProcedures.Evrono
             if (_webResourceHost == null)
                 _log.Error("Мониторинг процедур - браузер формы не был настроен, вкладка АБЭДО работать не будет.");
 
-            _bridge.DoSendStatistic(DMStatisticSections.MonitoringProcedures_EvronoTab.ToString());
+            _bridge.DoSendStatistic(DMStatisticSections.MonitoringProceduresEVRONO.ToString());
         }
 
         public void OnUpdateSettings(IMonitoringProceduresSettings settings)
