@@ -88,7 +88,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Controllers
         {
           Limit = 10,
           Offset = 0,
-          ShowProcedures = ProceduresCloseTypes.ShowAllProcedures,
+          ShowProcedures = ProceduresCloseTypes.All,
           ShowSubmitted = false
         };
       }
@@ -223,7 +223,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Controllers
         MailNumber = mailOutCount.ToString(),
         RecipientName  = "АКЦИОНЕРНОЕ ОБЩЕСТВО \"КОММЕРСАНТЪ\"",
         RecipientAddress = "121609, Россия, Москва, Рублевское шоссе, д. 28",
-        RequestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.NotSetup,
+        RequestType = OBVEVO.Domain.PacketRequest.RequestTypeEnum.Other,
         DocumentName = "Заявка-договор в Коммерсант по должнику",
         ReportString = "АКЦИОНЕРНОМУ ОБЩЕСТВУ \"КОММЕРСАНТЪ\" направлена заявка-договор в Коммерсант по должнику"
       };

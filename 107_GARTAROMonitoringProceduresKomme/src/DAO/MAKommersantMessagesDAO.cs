@@ -390,13 +390,13 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.DAO
                 }
             }
 
-            if (query.ShowProcedures != ProceduresCloseTypes.AnyProcedure)
+            if (query.ShowProcedures != ProceduresCloseTypes.All)
             {
                 if (sb.Length > 0) sb.Append("AND ");
                 sb.Append("MP.closed = @closed ");
                 // Closed filter: OnlyClosedProcedures gives true, any other value except
                 // AnyProcedure gives false.
-                bool closedValue = query.ShowProcedures == ProceduresCloseTypes.OnlyClosedProcedures;
+                bool closedValue = query.ShowProcedures == ProceduresCloseTypes.OnlyClosed;
                 if (addCmdParameters) DBCommandsHelper.AddParameterWithValue(cmd, "@closed", DbType.Boolean, closedValue);
             }
 

@@ -313,14 +313,14 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.DAO
 
       }
       // показывать процедуры - активные/закрытые/все
-      if (query.ShowProcedures != ProceduresCloseTypes.ShowAllProcedures)
+      if (query.ShowProcedures != ProceduresCloseTypes.All)
       {
         if (sb.Length > 0)
           sb.Append("AND ");
         sb.Append("MP.closed = @closed ");
         // Only active or closed reaches this point, so the flag is true for closed and false for
         // active.
-        var closed = query.ShowProcedures == ProceduresCloseTypes.ShowClosedProcedures;
+        var closed = query.ShowProcedures == ProceduresCloseTypes.OnlyClosed;
         cmd.AddParameterWithValue("@closed", DbType.Boolean, closed);
       }
       // по наименованию должника
@@ -369,9 +369,9 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.DAO
       // Open procedures (closed = false) always sort before closed ones; the optional date order
       // and then the debtor name only act within each group.
       sb.Append("MP.closed ASC ");
-      if (query.SortBySubmitDate != Seed.Enums.SortOrder.NotSetup)
+      if (query.SortBySubmitDate != Seed.Enums.SortOrder.None)
       {
-        var sortOrder = query.SortBySubmitDate == Seed.Enums.SortOrder.SortAscending ? "ASC" : "DESC";
+        var sortOrder = query.SortBySubmitDate == Seed.Enums.SortOrder.Ascending ? "ASC" : "DESC";
         sb.Append(", MP.submit_date " + sortOrder);
       }
       sb.Append(", D.name ASC ");

@@ -66,7 +66,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Services
             // The assignment text ends with "утвержден " and has no name. The manager's name added
             // on the next line completes that sentence, so these two appends must stay in this
             // order.
-            string assignee = GetManagerAssignanceText(info, ProcedureType.Observation);
+            string assignee = GetManagerAssignanceText(info, ProcedureType.Наблюдение);
             mes.Append(assignee);
             // The membership name is declined to genitive to read "член <of organisation>".
             string membership = _decliner.GetDeclension(info.MembershipName).Genitive;
@@ -111,7 +111,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Services
             mes.Append("по делу № " + ValueOrSpace(info.CaseNumber) + " " + ValueOrSpace(info.DebtorName) + " (");
             if (!String.IsNullOrWhiteSpace(info.DebtorOGRN)) { mes.Append("ОГРН " + info.DebtorOGRN + ", "); }
             mes.Append("ИНН " + ValueOrSpace(info.DebtorINN) + ", " + ValueOrSpace(info.RegisterAddres) + ") признано несостоятельным (банкротом), открыто конкурсное производство. ");
-            string assignee = GetManagerAssignanceText(info, ProcedureType.Conciliation);
+            string assignee = GetManagerAssignanceText(info, ProcedureType.Конкурсное_Производство);
             mes.Append(assignee);
             string membership = _decliner.GetDeclension(info.MembershipName).Genitive;
             mes.Append(ValueOrSpace(info.ManagerName) +
@@ -156,7 +156,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Services
             mes.Append("по делу № " + ValueOrSpace(info.CaseNumber) + " " + ValueOrSpace(info.DebtorName) + " (");
             if (!String.IsNullOrWhiteSpace(info.DebtorOGRN)) { mes.Append("ОГРН " + info.DebtorOGRN + ", "); }
             mes.Append("ИНН " + ValueOrSpace(info.DebtorINN) + ", " + ValueOrSpace(info.RegisterAddres) + ") признано несостоятельным (банкротом), открыто конкурсное производство по упрощенной процедуре отсутствующего должника. ");
-            string assignee = GetManagerAssignanceText(info, ProcedureType.DeadBankruptProcedure);
+            string assignee = GetManagerAssignanceText(info, ProcedureType.Отсутствующий_Должник);
             mes.Append(assignee);
             string membership = _decliner.GetDeclension(info.MembershipName).Genitive;
             mes.Append(ValueOrSpace(info.ManagerName) +
@@ -199,7 +199,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Services
             mes.Append("по делу № " + ValueOrSpace(info.CaseNumber) + " " + ValueOrSpace(info.DebtorName) + " (");
             if (!String.IsNullOrWhiteSpace(info.DebtorOGRN)) { mes.Append("ОГРН " + info.DebtorOGRN + ", "); }
             mes.Append("ИНН " + ValueOrSpace(info.DebtorINN) + ", " + ValueOrSpace(info.RegisterAddres) + ") введена процедура внешнего управления. ");
-            string assignee = GetManagerAssignanceText(info, ProcedureType.Administration);
+            string assignee = GetManagerAssignanceText(info, ProcedureType.Внешнее_Управление);
             mes.Append(assignee);
             string membership = _decliner.GetDeclension(info.MembershipName).Genitive;
             mes.Append(ValueOrSpace(info.ManagerName) +
@@ -250,7 +250,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Services
             // is non-empty. It sits inside the same brackets as the debtor's details.
             if (!String.IsNullOrEmpty(info.PreviousFiosFormulation)) mes.Append(", " + info.PreviousFiosFormulation);
             mes.Append(") признано обоснованным и введена процедура реструктуризации долгов гражданина. ");
-            string assignee = GetManagerAssignanceText(info, ProcedureType.StrucureDebt);
+            string assignee = GetManagerAssignanceText(info, ProcedureType.Реструктуризация_Долгов);
             mes.Append(assignee);
             string membership = _decliner.GetDeclension(info.MembershipName).Genitive;
             mes.Append(ValueOrSpace(info.ManagerName) +
@@ -312,7 +312,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Services
             else
                 mes.Append(") признан несостоятельным ");
             mes.Append("(банкротом) и введена процедура реализации имущества гражданина. ");
-            string assignee = GetManagerAssignanceText(info, ProcedureType.Reallization);
+            string assignee = GetManagerAssignanceText(info, ProcedureType.Реализация_Имущества);
             mes.Append(assignee);
             string membership = _decliner.GetDeclension(info.MembershipName).Genitive;
             mes.Append(ValueOrSpace(info.ManagerName) +
@@ -394,21 +394,21 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Services
             string text = null;
             switch (procedureType)
             {
-                case ProcedureType.Observation:
+                case ProcedureType.Наблюдение:
                     text = "Временный управляющий";
                     break;
                 // Both competitive proceedings and the simplified absent-debtor procedure use the
                 // same manager title.
-                case ProcedureType.Conciliation:
-                case ProcedureType.DeadBankruptProcedure:
+                case ProcedureType.Конкурсное_Производство:
+                case ProcedureType.Отсутствующий_Должник:
                     text = $"Конкурсный управляющий";
                     break;
-                case ProcedureType.Administration:
+                case ProcedureType.Внешнее_Управление:
                     text = $"Внешний управляющий";
                     break;
                 // Debt restructuring and sale of property both have a financial manager.
-                case ProcedureType.StrucureDebt:
-                case ProcedureType.Reallization:
+                case ProcedureType.Реструктуризация_Долгов:
+                case ProcedureType.Реализация_Имущества:
                     text = $"Финансовый управляющий";
                     break;
                 default:
