@@ -394,8 +394,8 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.DAO
             {
                 if (sb.Length > 0) sb.Append("AND ");
                 sb.Append("MP.closed = @closed ");
-                // Closed filter: OnlyClosedProcedures gives true, any other value except
-                // AnyProcedure gives false.
+                // Closed filter: OnlyClosed gives true, any other value except
+                // All gives false.
                 bool closedValue = query.ShowProcedures == ProceduresCloseTypes.OnlyClosed;
                 if (addCmdParameters) DBCommandsHelper.AddParameterWithValue(cmd, "@closed", DbType.Boolean, closedValue);
             }
