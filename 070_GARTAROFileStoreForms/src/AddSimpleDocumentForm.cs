@@ -156,7 +156,8 @@ namespace GARTARO.FileStore.Forms
             {
                 // SavedDocs is set on a worker thread and read by the caller only after the dialog
                 // returns OK.
-                SavedDocs = _docAdder.SaveFileContent(documentJson);
+                var document = Newtonsoft.Json.JsonConvert.DeserializeObject<DocumentScan>(documentJson);
+                SavedDocs = (DocumentScanList)Invoke(new Func<DocumentScan, IWin32Window, DocumentScanList>(_docAdder.AddDocument), document, this);
             })
                 .ContinueWith(t =>
                 {
