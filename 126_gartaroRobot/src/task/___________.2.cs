@@ -1,7 +1,5 @@
-using GARTARO.Robot.task.Нумератор;
 using GARTARO.Robot.task.Публикация_в_коммерсанте.О_введении_процедуры;
 using GARTARO.Robot.task.Собрание_кредиторов;
-using GARTARO.Norbebex;
 using System;
 using System.Reflection;
 

@@ -1,12 +1,10 @@
-using GARTARO.Data;
 using GARTARO.Robot.task;
-using GARTARO.Web;
 using log4net;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Xml;
-using static GARTARO.Robot.task.Исходящее;
+using static GARTARO.Robot.Исходящее;
 
 namespace GARTARO.Robot.task
 {

@@ -1,5 +1,5 @@
 using System.Data.SqlClient;
-using GARTARO.Robot.Исходящее;
+using static GARTARO.Robot.Исходящее;
 
 namespace GARTARO.Robot.task
 {

@@ -1,4 +1,4 @@
-using GARTARO.Robot.Исходящее;
+using static GARTARO.Robot.Исходящее;
 using System.Data.SqlClient;
 
 namespace GARTARO.Robot.task

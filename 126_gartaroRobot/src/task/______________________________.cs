@@ -1,4 +1,4 @@
-using GARTARO.Robot.Исходящее;
+using static GARTARO.Robot.Исходящее;
 
 namespace GARTARO.Robot.task
 {

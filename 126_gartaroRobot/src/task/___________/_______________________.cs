@@ -1,4 +1,3 @@
-using GARTARO.Robot.MHelpers;
 using GARTARO.Robot.task.Собрание_кредиторов;
 
 namespace GARTARO.Robot.task.Сотрудников

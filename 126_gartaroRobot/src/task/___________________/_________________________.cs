@@ -1,5 +1,3 @@
-using GARTARO.Robot.MHelpers;
-using GARTARO.Norbebex;
 
 namespace GARTARO.Robot.task.Собрание_кредиторов
 {

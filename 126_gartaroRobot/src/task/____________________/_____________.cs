@@ -1,6 +1,4 @@
-using GARTARO.Robot.MHelpers;
 using GARTARO.Robot.task.Собрание_кредиторов;
-using GARTARO.Norbebex;
 
 namespace GARTARO.Robot.task.Уведомить_кредиторов
 {
