@@ -1429,3 +1429,75 @@ CREATE TABLE Suggestion (
     suggestion_text text
 );
 
+
+-- ===== GARTARO monitoring, EFRSB, procedure status, background tasks, mail marks, task robot =====
+-- Tables of the GARTARO parts' own DAOs and DataSets (columns as their SQL and the EfrsbDemandDS
+-- schema use them).
+
+-- Completion result of a procedure (064 ProcedureStatusDAO); its status is ManagerProcedure.procedure_status.
+CREATE TABLE ManagerProcedureFinish (
+    manproc_id uuid PRIMARY KEY,
+    court_act text,
+    court_date timestamp,
+    court_name text,
+    resolution_date timestamp,
+    release_type text,
+    release_text text,
+    definition_type text
+);
+
+-- EFRSB publications a procedure needs or has (091 EfrsbDemandDAO, GARTARO.EFRSB.DB.Datasets.EfrsbDemandDS).
+CREATE TABLE EfrsbDemand (
+    id uuid PRIMARY KEY,
+    manager_procedure_id uuid,
+    item_id uuid,
+    debtor_id uuid,
+    message_number varchar(50),
+    message_date timestamp,
+    message_efrsb_identity uuid,
+    message_type smallint,
+    message_arbitral_decree_type smallint,
+    date_need_occurrence timestamp,
+    date_estimated timestamp,
+    item_type smallint
+);
+
+-- Queue of the background-tasks console (090 BackgroundTasksDAO).
+CREATE TABLE BackgroundTasks (
+    id uuid PRIMARY KEY,
+    author_id uuid,
+    task_number integer,
+    task_date_start timestamp,
+    task_date_finish timestamp,
+    task_date_last_update timestamp,
+    task_planned_completion_time integer,
+    task_current_status smallint,
+    task_operation_type smallint,
+    task_operation_json text,
+    task_details_log_json text
+);
+
+-- Marks of incoming mail (088 MailMarkDAO): fixed slots that the user names and colours; MailIn.code_mark points at one.
+CREATE TABLE MailMark (
+    code_number smallint PRIMARY KEY,
+    name text,
+    color_code text
+);
+INSERT INTO MailMark (code_number) VALUES (1), (2), (3), (4), (5), (6), (7), (8);
+
+-- Roles of users in project groups (043: groups the current user has no access to).
+CREATE TABLE ProjectGroupUserRole (
+    project_group_id integer,
+    user_id uuid,
+    role_id integer
+);
+
+-- EFRSB messages loaded for a debtor (126 task robot).
+CREATE TABLE ElrolorMessages (
+    debtor_id uuid,
+    revision integer,
+    body text,
+    publish_date timestamp,
+    message_type text,
+    message_number text
+);
