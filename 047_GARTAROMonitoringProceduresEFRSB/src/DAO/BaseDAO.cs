@@ -114,7 +114,7 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.DAO
             if (query.FilterModel.ShowProcedures != ProceduresCloseTypes.All)
             {
                 condition.AppendWithAnd("MP.closed = @closed");
-                cmd.AddParameterWithValue("@closed", DbType.Boolean, query.FilterModel.ShowProcedures == ProceduresCloseTypes.OnlyOpen);
+                cmd.AddParameterWithValue("@closed", DbType.Boolean, query.FilterModel.ShowProcedures == ProceduresCloseTypes.OnlyClosed);
             }
 
             return condition;
