@@ -39,7 +39,7 @@ namespace GARTARO.Debtor.Seed.Model
         public string SNILS { get; set; } = string.Empty;
 
         [JsonProperty("notificationReachAge")]
-        public NotificationReachAge NotificationReachAge { get; set; } = NotificationReachAge.NotReached;
+        public NotificationReachAge NotificationReachAge { get; set; } = NotificationReachAge.NoNotify;
 
         /// <summary>
         /// Nested objects start as new instances, so a blank model already carries empty passport,
@@ -55,7 +55,7 @@ namespace GARTARO.Debtor.Seed.Model
         public bool Sex { get; set; }
 
         [JsonProperty("relationship")]
-        public RelationshipType Relationship { get; set; } = RelationshipType.Undefined;
+        public RelationshipType Relationship { get; set; } = RelationshipType.None;
 
         /// <summary>
         /// Serialized through DateConverter rather than the default DateTime format; null means no
