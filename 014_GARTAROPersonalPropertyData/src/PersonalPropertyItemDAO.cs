@@ -95,7 +95,7 @@ namespace GARTARO.PersonalProperty.Data
                     // A fresh id is assigned before mapping so the row and the returned value
                     // carry the same id.
                     item.ItemId = Guid.NewGuid();
-                    item.Map(row);
+                    row.Map(item);
                     InsertCommand.CommandText = sb.ToString();
 
                     // The row must be in the table as Added, or da.Update has nothing to insert.

@@ -4,9 +4,7 @@ using GARTARO.CreditorMeetings.Data.DataSet;
 using GARTARO.CreditorMeetings.Data.Interfaces;
 using GARTARO.CreditorMeetings.Data.Utils;
 using OBVEVO.Domain.CreditorMeetings.Claim;
-using OBVEVO.Domain.CreditorMeetings.Debtor;
 using OBVEVO.Domain.CreditorMeetings.Member;
-using OBVEVO.Domain.CreditorMeetings.Vote;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -45,6 +43,14 @@ namespace GARTARO.CreditorMeetings.Core
             this._memberDAO = memberDAO;
             this._manprocId = manprocId;
             this._meetingDate = meetingDate;
+        }
+
+        /// <summary>
+        /// The form the program and MeetingFactory use: the flag picks the members of a builder debtor's meetings.
+        /// </summary>
+        public CreditorMeetingController(IDbConnection conn, bool isBuilding, Guid manprocId, DateTime? meetingDate = null)
+            : this(isBuilding ? new BuildingMeetingMemberDAO(conn) : new CreditorMeetingMemberDAO(conn), manprocId, meetingDate)
+        {
         }
 
         private CreditorMemberDS FillMethod(DateTime? date)

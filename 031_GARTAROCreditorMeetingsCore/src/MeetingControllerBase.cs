@@ -1,8 +1,6 @@
 using GARTARO.CreditorMeetings.Core.Interfaces;
 using OBVEVO.Domain.CreditorMeetings.Claim;
-using OBVEVO.Domain.CreditorMeetings.Debtor;
 using OBVEVO.Domain.CreditorMeetings.Member;
-using OBVEVO.Domain.CreditorMeetings.Vote;
 using System;
 using System.Collections.Generic;
 

@@ -1,6 +1,7 @@
 using System;
 using System.Data;
 using System.Data.OleDb;
+using GARTARO.DBHelpers;
 using GARTARO.PersonalProperty.Data.Interfaces;
 
 namespace GARTARO.PersonalProperty.Data.DbParamExtensions

@@ -3,6 +3,7 @@ using System.Data;
 using Npgsql;
 using System;
 using System.Data.Common;
+using GARTARO.DBHelpers;
 using GARTARO.PersonalProperty.Data.Interfaces;
 using System.Text.RegularExpressions;
 

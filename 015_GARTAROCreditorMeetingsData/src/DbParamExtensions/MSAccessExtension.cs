@@ -1,5 +1,6 @@
 using GARTARO.CreditorMeetings.Data;
 using GARTARO.CreditorMeetings.Data.Interfaces;
+using GARTARO.DBHelpers;
 using System;
 using System.Data;
 using System.Data.OleDb;

@@ -1,5 +1,6 @@
 using GARTARO.CreditorMeetings.Data;
 using GARTARO.CreditorMeetings.Data.Interfaces;
+using GARTARO.DBHelpers;
 using Npgsql;
 using NpgsqlTypes;
 using System;
