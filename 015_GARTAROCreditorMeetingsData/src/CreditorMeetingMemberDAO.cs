@@ -253,8 +253,7 @@ namespace GARTARO.CreditorMeetings.Data
 
 			foreach (var group in memberDS.CreditorClaim.Where(t=>!t.Isclaim_group_idNull()).GroupBy(t=>t.claim_group_id))
 			{
-				// Sum will throw if any _sum_paid is DBNull, which is what SUM returns for a claim
-				// with no payment rows.
+				// A claim with no payment rows has a null SUM, which the data set reads as 0.
 				decimal sumPaid = group.Sum(t=>t._sum_paid);
 				decimal claimSum = group.First().claim_sum;
 

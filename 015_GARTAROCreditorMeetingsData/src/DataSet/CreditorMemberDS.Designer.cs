@@ -656,11 +656,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string lastname {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.lastnameColumn]));
+                    if (this.IslastnameNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.lastnameColumn]));
                     }
                 }
                 set {
@@ -670,11 +670,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string firstname {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.firstnameColumn]));
+                    if (this.IsfirstnameNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.firstnameColumn]));
                     }
                 }
                 set {
@@ -684,11 +684,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string middlename {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.middlenameColumn]));
+                    if (this.IsmiddlenameNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.middlenameColumn]));
                     }
                 }
                 set {
@@ -712,11 +712,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string inn {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.innColumn]));
+                    if (this.IsinnNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.innColumn]));
                     }
                 }
                 set {
@@ -768,11 +768,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string post_index {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.post_indexColumn]));
+                    if (this.Ispost_indexNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.post_indexColumn]));
                     }
                 }
                 set {
@@ -782,11 +782,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string region1 {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.region1Column]));
+                    if (this.Isregion1Null()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.region1Column]));
                     }
                 }
                 set {
@@ -796,11 +796,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string city {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.cityColumn]));
+                    if (this.IscityNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.cityColumn]));
                     }
                 }
                 set {
@@ -810,11 +810,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string a_address {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.a_addressColumn]));
+                    if (this.Isa_addressNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.a_addressColumn]));
                     }
                 }
                 set {
@@ -824,11 +824,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string post_index2 {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.post_index2Column]));
+                    if (this.Ispost_index2Null()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.post_index2Column]));
                     }
                 }
                 set {
@@ -838,11 +838,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string region2 {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.region2Column]));
+                    if (this.Isregion2Null()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.region2Column]));
                     }
                 }
                 set {
@@ -852,11 +852,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string city2 {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.city2Column]));
+                    if (this.Iscity2Null()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.city2Column]));
                     }
                 }
                 set {
@@ -866,11 +866,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public string a_address2 {
                 get {
-                    try {
-                        return ((string)(this[this.tableContact.a_address2Column]));
+                    if (this.Isa_address2Null()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableContact.a_address2Column]));
                     }
                 }
                 set {
@@ -2764,11 +2764,11 @@ namespace GARTARO.CreditorMeetings.Data.DataSet {
             
             public decimal _sum_paid {
                 get {
-                    try {
-                        return ((decimal)(this[this.tableCreditorClaim._sum_paidColumn]));
+                    if (this.Is_sum_paidNull()) {
+                        return 0m;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((decimal)(this[this.tableCreditorClaim._sum_paidColumn]));
                     }
                 }
                 set {
