@@ -293,7 +293,7 @@ namespace GARTARO.MassReport.Data
 
                 // NotGenerated has no stored value. It matches rows where the LEFT JOIN found no
                 // report, so it is tested with IS NULL and not through a parameter.
-                if (filters.StatusFilter == MassReport.ReportStatus.NotGenerated)
+                if (filters.StatusFilter == MassReport.ReportStatus.None)
                 {
                     condition.Append("R.status is null ");
                 }
@@ -339,10 +339,10 @@ namespace GARTARO.MassReport.Data
             var condition = new StringBuilder();
             if (filters.SortStatusMode != SortMode.None)
             {
-                var sortMod = filters.SortStatusMode == SortMode.Down ? "DESC" : "ASC";
+                var sortMod = filters.SortStatusMode == SortMode.Descending ? "DESC" : "ASC";
                 // NULLS FIRST and NULLS LAST are only added on PostgreSQL. On MA, nulls sort
                 // wherever that engine puts them.
-                var nullPlacing = MassReport.SortMode.Up == filters.SortStatusMode ? "NULLS FIRST" : "NULLS LAST";
+                var nullPlacing = MassReport.SortMode.Ascending == filters.SortStatusMode ? "NULLS FIRST" : "NULLS LAST";
                 condition.Append("R.status " + sortMod);
                 if (isPG)
                 {
@@ -357,8 +357,8 @@ namespace GARTARO.MassReport.Data
                     condition.Append(", ");
                 }
 
-                var sortMod = filters.SortPeriodMode == SortMode.Down ? "DESC" : "ASC";
-                var nullPlacing = SortMode.Up == filters.SortStatusMode ? "NULLS FIRST" : "NULLS LAST";
+                var sortMod = filters.SortPeriodMode == SortMode.Descending ? "DESC" : "ASC";
+                var nullPlacing = SortMode.Ascending == filters.SortStatusMode ? "NULLS FIRST" : "NULLS LAST";
                 condition.Append("R.period_end_date " + sortMod);
                 if (isPG)
                 {
