@@ -85,7 +85,7 @@ namespace GARTARO.MassReport.Core
         {
             if (!action.ReportAction.HasValue)
                 return;
-            var taskId = ProcessTimeHelper.Instance.StartSubprocess(OBVEVO.Domain.ProcessTimeHelper.ProcessType.MassReport);
+            var taskId = ProcessTimeHelper.Instance.StartSubprocess(OBVEVO.Domain.ProcessTimeHelper.ProcessType.Updating);
             try
             {
                 if (action.IsCancelAction)
@@ -95,7 +95,7 @@ namespace GARTARO.MassReport.Core
 
                 switch (action.ReportAction)
                 {
-                    case ReportStatus.Planned:
+                    case ReportStatus.None:
                         DeleteReports(action.ReportList);
                         break;
                     default:
@@ -183,17 +183,17 @@ namespace GARTARO.MassReport.Core
                     _reportDAO.Delete(report);
 
                     string procFolderPath = _reportPreviewBridge.GetProcedureFolderPath(report.ManProcId);
-                    string attachedDocsFolderPath = Path.Combine(procFolderPath, AMAFileStorage.AttachmentReportDocsFolder.GetFolderName());
+                    string attachedDocsFolderPath = Path.Combine(procFolderPath, AMAFileStorage.Attachment.GetFolderName());
                     if (Directory.Exists(attachedDocsFolderPath))
                         ClearDirectory(attachedDocsFolderPath);
 
-                    string reportFolderPath = Path.Combine(Path.Combine(procFolderPath, AMAFileStorage.MassLetters.GetFolderName()), report.FileName);
+                    string reportFolderPath = Path.Combine(Path.Combine(procFolderPath, AMAFileStorage.Report.GetFolderName()), report.FileName);
                     if (Directory.Exists(reportFolderPath))
                         CreateArbitrDocsBackup(reportFolderPath);
                 }
                 else
                 {
-                    if (report.Status == ReportStatus.Planned)
+                    if (report.Status == ReportStatus.None)
                         _reportDAO.Delete(report);
                 }
             }
@@ -209,8 +209,8 @@ namespace GARTARO.MassReport.Core
 
         private void CollectHtmlTemplates(List<Report> reports)
         {
-            string tempPath = Path.Combine(Path.GetTempPath(), AMAFileStorage.MassLetters.GetFolderName());
-            string reportFolder = Path.Combine(Settings.Instance.AConnectedFMRoot, AMAFileStorage.MassLetterTemplatesStorage.GetFolderName(), DateTime.Now.ToShortDateString());
+            string tempPath = Path.Combine(Path.GetTempPath(), AMAFileStorage.Report.GetFolderName());
+            string reportFolder = Path.Combine(Settings.Instance.AConnectedFMRoot, AMAFileStorage.ReportTemplate.GetFolderName(), DateTime.Now.ToShortDateString());
             Directory.CreateDirectory(reportFolder);
             foreach (var report in reports)
             {
@@ -223,7 +223,7 @@ namespace GARTARO.MassReport.Core
         private void ClearTempFiles(Guid manProcId)
         {
             string param = manProcId.ToString();
-            DirectoryInfo di = new DirectoryInfo(Path.Combine(Path.GetTempPath(), AMAFileStorage.MassLetters.GetFolderName()));
+            DirectoryInfo di = new DirectoryInfo(Path.Combine(Path.GetTempPath(), AMAFileStorage.Report.GetFolderName()));
 
             try
             {
@@ -259,7 +259,7 @@ namespace GARTARO.MassReport.Core
 
         public GenerationReport PrepareReportData(Report report)
         {
-            var prepareDataId = ProcessTimeHelper.Instance.StartSubprocess(OBVEVO.Domain.ProcessTimeHelper.ProcessType.Preparing);
+            var prepareDataId = ProcessTimeHelper.Instance.StartSubprocess(OBVEVO.Domain.ProcessTimeHelper.ProcessType.DataCollection);
             try
             {
                 return _reportPreviewBridge.PreparePersonal(report);
@@ -301,13 +301,13 @@ namespace GARTARO.MassReport.Core
         {
             try
             { 
-                if (String.IsNullOrEmpty(report.FileName) || report.Status == ReportStatus.Saved)
+                if (String.IsNullOrEmpty(report.FileName) || report.Status == ReportStatus.Stored)
                 {
                     _reportPreviewBridge.ShowPersonalPreviewReportAU(report.ManProcId, report.ProcedureId, owner);
                 }
                 else
                 {
-                    string reportFolder = Path.Combine(_reportPreviewBridge.GetProcedureFolderPath(report.ManProcId), AMAFileStorage.MassLetters.GetFolderName());
+                    string reportFolder = Path.Combine(_reportPreviewBridge.GetProcedureFolderPath(report.ManProcId), AMAFileStorage.Report.GetFolderName());
                     string path = Path.Combine(reportFolder, report.FileName).Replace("\\\\", "\\") + ".doc";
                     if (path.ElementAt(0) == '\\')
                         path = "\\" + path;
@@ -328,7 +328,7 @@ namespace GARTARO.MassReport.Core
         public string GetReportFullPath(Guid manProcId, string fileName)
         {
             string procedureFolderPath = _reportPreviewBridge.GetProcedureFolderPath(manProcId);
-            string reportFolder = Path.Combine(procedureFolderPath, AMAFileStorage.MassLetters.GetFolderName());
+            string reportFolder = Path.Combine(procedureFolderPath, AMAFileStorage.Report.GetFolderName());
             if (String.IsNullOrEmpty(fileName))
                 fileName = _reportPreviewBridge.SetFileName(manProcId);
             string fullPath = Path.Combine(reportFolder, fileName).Replace("\\\\", "\\") + ".doc";
@@ -383,7 +383,7 @@ namespace GARTARO.MassReport.Core
             var result = new List<Report>();
             foreach (var report in reportList)
             {
-                if(report.Status == ReportStatus.Planned || !File.Exists(this.GetReportFullPath(report.ManProcId, report.FileName)))
+                if(report.Status == ReportStatus.None || !File.Exists(this.GetReportFullPath(report.ManProcId, report.FileName)))
                     result.Add(report);
             }
             return result;
@@ -409,7 +409,7 @@ namespace GARTARO.MassReport.Core
             var report = this.GetByManProcId(manProcId);
 
             string procedureFolderPath = _reportPreviewBridge.GetProcedureFolderPath(manProcId);
-            string reportFolder = Path.Combine(procedureFolderPath, AMAFileStorage.MassLetters.GetFolderName());
+            string reportFolder = Path.Combine(procedureFolderPath, AMAFileStorage.Report.GetFolderName());
             
             string fullPath = Path.Combine(reportFolder, report.FileName);
 
@@ -426,7 +426,7 @@ namespace GARTARO.MassReport.Core
 
             string procedureFolderPath = _reportPreviewBridge.GetProcedureFolderPath(manProcId);
             string massLettersFolderPath = Path.Combine(procedureFolderPath,
-                AMAFileStorage.MassLetters.GetFolderName());
+                AMAFileStorage.Report.GetFolderName());
             
             string reportCreateFolderPath = Path.Combine(massLettersFolderPath, report.FileName);
             if (Directory.Exists(reportCreateFolderPath))
@@ -441,7 +441,7 @@ namespace GARTARO.MassReport.Core
                 List<Attachment> attachments =
                     JsonConvert.DeserializeObject<List<Attachment>>(report.AttachmentsJson);
                 string attachedDocsFolder = Path.Combine(procedureFolderPath,
-                    AMAFileStorage.AttachmentReportDocsFolder.GetFolderName());
+                    AMAFileStorage.Attachment.GetFolderName());
                 string attachedDocsFolderPath = Path.Combine(attachedDocsFolder,
                     "Вложения_" + report.FileName);
                 this.CopyAttachmentsFilesAndCountPages(attachments, attachedDocsFolderPath, reportCreateFolderPath);
@@ -483,7 +483,7 @@ namespace GARTARO.MassReport.Core
         public void OpenReportFolder(Guid manProcId, string fileName, WinForms.IWin32Window owner)
         {
             string filesFolderPath = _reportPreviewBridge.GetProcedureFolderPath(manProcId);
-            string massLettersFolderPath = Path.Combine(filesFolderPath, AMAFileStorage.MassLetters.GetFolderName());
+            string massLettersFolderPath = Path.Combine(filesFolderPath, AMAFileStorage.Report.GetFolderName());
             if (Directory.Exists(massLettersFolderPath))
             {
                 string reportFilePath = Path.Combine(massLettersFolderPath, fileName + ".doc");

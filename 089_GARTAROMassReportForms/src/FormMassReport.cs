@@ -402,7 +402,7 @@ namespace GARTARO.MassReport.Forms
             string reportJson = JsonConvert.SerializeObject(report).Replace("\\", "\\\\").Replace("'", "\\'");
             // The id is kept in a field and read back by PrintReportInWord when the page answers
             // with print parameters.
-            _templatePreparingCallbackId = ProcessTimeHelper.Instance.StartSubprocess(ProcessType.TemplatePreparing);
+            _templatePreparingCallbackId = ProcessTimeHelper.Instance.StartSubprocess(ProcessType.HtmlPreparing);
             InvokeScript("window.externalObj.generateReportByTemplate", reportJson);
         }
 
@@ -784,7 +784,7 @@ namespace GARTARO.MassReport.Forms
                 _controllerProvider.UpdateReports(report.ReportList);
 
                 BackgroundTasksInfo task = BackgroundTasksController.NewInfoForGenerationReportAU(_controllerProvider.UserId,
-                    BackgroundTasksController.ConvertTo(report, ReportStatus.Formed));
+                    BackgroundTasksController.ConvertTo(report, ReportStatus.Ready));
 
                 BackgroundTasksDAO.DoInsert(task);
 
@@ -818,7 +818,7 @@ namespace GARTARO.MassReport.Forms
 
                 _controllerProvider.UpdateReports(report.ReportList);
 
-                BackgroundTasksInfo task = BackgroundTasksController.NewInfo(_controllerProvider.UserId, TaskOperationType.MassReport,
+                BackgroundTasksInfo task = BackgroundTasksController.NewInfo(_controllerProvider.UserId, TaskOperationType.GenerationReportAU,
                     BackgroundTasksController.ConvertTo(report, newReportStatus));
 
                 BackgroundTasksDAO.DoInsert(task);

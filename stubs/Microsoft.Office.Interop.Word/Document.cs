@@ -187,6 +187,9 @@ namespace Microsoft.Office.Interop.Word
             }
         }
 
+        /// <summary>Pages are counted when asked for (ComputeStatistics); nothing to lay out before.</summary>
+        public void Repaginate() { }
+
         /// <summary>Pages counted as in a plain layout: 50 lines of 80 characters each.</summary>
         public int ComputeStatistics(WdStatistic Statistic, [Optional] ref object IncludeFootnotesAndEndnotes)
         {

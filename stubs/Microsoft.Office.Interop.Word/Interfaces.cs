@@ -9,16 +9,16 @@ namespace Microsoft.Office.Interop.Word
     [ComImport, Guid("56b062b2-fcf5-44a6-af09-b61ee0bc9a83")]
     public interface _Application
     {
+        Documents Documents { get; }
+        bool Visible { get; set; }
         void Quit([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
     }
     [ComImport, Guid("319d6839-31ae-2ba5-cfd7-d7d14a6b08e8"), CoClass(typeof(ApplicationClass))]
     public interface Application : _Application
     {
         Microsoft.Office.Core.CommandBars CommandBars { get; }
-        Documents Documents { get; }
         Document ActiveDocument { get; }
         Selection Selection { get; }
-        bool Visible { get; set; }
         bool ScreenUpdating { get; set; }
         WdAlertLevel DisplayAlerts { get; set; }
         Options Options { get; }
@@ -36,8 +36,15 @@ namespace Microsoft.Office.Interop.Word
         Document Add([Optional] ref object Template, [Optional] ref object NewTemplate, [Optional] ref object DocumentType, [Optional] ref object Visible);
         void Close([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
     }
+    [ComImport, Guid("0002096b-0000-0000-c000-000000000046")]
+    public interface _Document
+    {
+        void Repaginate();
+        int ComputeStatistics(WdStatistic Statistic, [Optional] ref object IncludeFootnotesAndEndnotes);
+        void Close([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
+    }
     [ComImport, Guid("cac93ca7-2812-55e7-cf9f-1982cef9a335")]
-    public interface Document
+    public interface Document : _Document
     {
         string FullName { get; }
         string Name { get; }
@@ -52,12 +59,10 @@ namespace Microsoft.Office.Interop.Word
         Range Range([Optional] ref object Start, [Optional] ref object End);
         void Activate();
         void Save();
-        int ComputeStatistics(WdStatistic Statistic, [Optional] ref object IncludeFootnotesAndEndnotes);
         void Unprotect([Optional] ref object Password);
         void Protect(WdProtectionType Type, [Optional] ref object NoReset, [Optional] ref object Password, [Optional] ref object UseIRM, [Optional] ref object EnforceStyleLock);
         void SaveAs([Optional] ref object FileName, [Optional] ref object FileFormat, [Optional] ref object LockComments, [Optional] ref object Password, [Optional] ref object AddToRecentFiles, [Optional] ref object WritePassword, [Optional] ref object ReadOnlyRecommended, [Optional] ref object EmbedTrueTypeFonts, [Optional] ref object SaveNativePictureFormat, [Optional] ref object SaveFormsData, [Optional] ref object SaveAsAOCELetter, [Optional] ref object Encoding, [Optional] ref object InsertLineBreaks, [Optional] ref object AllowSubstitutions, [Optional] ref object LineEnding, [Optional] ref object AddBiDiMarks);
         void SaveAs2([Optional] ref object FileName, [Optional] ref object FileFormat, [Optional] ref object LockComments, [Optional] ref object Password, [Optional] ref object AddToRecentFiles, [Optional] ref object WritePassword, [Optional] ref object ReadOnlyRecommended, [Optional] ref object EmbedTrueTypeFonts, [Optional] ref object SaveNativePictureFormat, [Optional] ref object SaveFormsData, [Optional] ref object SaveAsAOCELetter, [Optional] ref object Encoding, [Optional] ref object InsertLineBreaks, [Optional] ref object AllowSubstitutions, [Optional] ref object LineEnding, [Optional] ref object AddBiDiMarks, [Optional] ref object CompatibilityMode);
-        void Close([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument);
     }
     [ComImport, Guid("d16346b4-66fe-1b00-739d-7922af155827")]
     public interface Range

@@ -8,7 +8,6 @@ using Newtonsoft.Json;
 
 using OBVEVO.Domain.FileStorage;
 using OBVEVO.Domain.MassReport;
-using OBVEVO.Domain.NSI;
 using OBVEVO.Common;
 
 using System;
@@ -122,7 +121,7 @@ namespace GARTARO.MassReport.Core.Controllers
         public int GetMaxPosibleDirectoryPathLength(Report report)
         {
             var currentManProcFolderPath = _reportPreviewBridge.GetProcedureFolderPath(report.ManProcId);
-            var currentArbitrReportsFolderPath = Path.Combine(currentManProcFolderPath, AMAFileStorage.ArbitrReports.GetFolderName());
+            var currentArbitrReportsFolderPath = Path.Combine(currentManProcFolderPath, AMAFileStorage.Report.GetFolderName());
             var currentReportFilePath = Path.Combine(currentArbitrReportsFolderPath, report.FileName);
             var currentReportFilePathLength = currentReportFilePath.Length;
 

@@ -5,6 +5,7 @@ using Microsoft.Office.Interop.Word;
 using GARTARO.MassReport.Interfaces.PacketReports;
 
 using OBVEVO.Domain.FileStorage;
+using OBVEVO.Domain.MassReport;
 using OBVEVO.Domain.MassReport.PacketReport;
 using OBVEVO.Common;
 using OBVEVO.SharpUtils;
@@ -65,15 +66,15 @@ namespace GARTARO.MassReport.Core.Controllers
         {
             var reports = _dao.GetAllReports(_managerId).ToList();
 
-            reports.RemoveAll(r => r.Status == ReportStatus.NotCreated);
+            reports.RemoveAll(r => r.Status == ReportStatus.None);
 
             if (filters != null)
             {
                 // When the filter is Show with an empty creditor list, the result is empty.
-                if (filters.Creditors.Length == 0 && filters.CreditorFiltrationType == CreditorFiltrationType.Show)
+                if (filters.Creditors.Length == 0 && filters.CreditorFiltrationType == CreditorFiltrationType.Selected)
                     reports.Clear();
 
-                if (filters.Status != ReportStatus.Undefined)
+                if (filters.Status != ReportStatus.None)
                     reports.RemoveAll(r => r.Status != filters.Status);
 
                 // filters.Creditors must hold lower-case names, because each report's creditor
@@ -95,7 +96,7 @@ namespace GARTARO.MassReport.Core.Controllers
 
         public void OpenReportsFolder()
         {
-            var reportsPath = Path.Combine(Settings.Instance.AConnectedFMRoot, AMAFileStorage.PacketReports.GetFolderName());
+            var reportsPath = Path.Combine(Settings.Instance.AConnectedFMRoot, AMAFileStorage.PacketReport.GetFolderName());
             // GetQuarterPart's result has 1 added to form the folder name, for example 2кв_ for
             // the second quarter. This must match the folder that SaveReportPacket creates.
             var currentQuarterFolderName = $"{QuarterHelper.GetQuarterPart(DateTime.Now) + 1}кв_{DateTime.Now.Year}";
@@ -125,7 +126,7 @@ namespace GARTARO.MassReport.Core.Controllers
 
             var startSaveTime = DateTime.Now.TimeOfDay;
 
-            var reportsPath = Path.Combine(Settings.Instance.AConnectedFMRoot, AMAFileStorage.PacketReports.GetFolderName());
+            var reportsPath = Path.Combine(Settings.Instance.AConnectedFMRoot, AMAFileStorage.PacketReport.GetFolderName());
 
             var currentQuarterFolderName = $"{QuarterHelper.GetQuarterPart(DateTime.Now) + 1}кв_{DateTime.Now.Year}";
             var currentQuarterFolderPath = Path.Combine(reportsPath, currentQuarterFolderName);
@@ -187,7 +188,7 @@ namespace GARTARO.MassReport.Core.Controllers
                             File.Copy(reportPath, backupTempFilePath);
 
                             //В отчете загруженном после даты перехода не производится установка флага FormattingEnabled
-                            if (report.Status > ReportStatus.UnchangedReport)
+                            if (report.Status > ReportStatus.Ready)
                                 File.SetAttributes(backupTempFilePath, FileAttributes.Normal);
 
                             var reportPdfPath = Path.Combine(creditorSavingFolderPath, report.FileName + ".pdf");

@@ -287,7 +287,7 @@ public class ReportSentCreditorsController : IReportSentCreditorsController, IDi
             File.Copy(reportPath, tempFilePath);
             // Reports past Edited are copied with their file attributes, so the copy is reset to
             // Normal before Word opens it.
-            if (report.Status > ReportStatus.Edited)
+            if (report.Status > ReportStatus.Ready)
                 File.SetAttributes(tempFilePath, FileAttributes.Normal);
             var pdfPath = _bridge.ConvertReportToPdf(tempFilePath, _wordApp);
             if (string.IsNullOrEmpty(pdfPath))
@@ -331,7 +331,7 @@ public class ReportSentCreditorsController : IReportSentCreditorsController, IDi
             _bridge.ProgressFormShowMessage("Отправили отчет кредиторам, обновляем статус...");
             // The PDF is kept next to the stored .doc in the sent-to-creditors folder, overwriting
             // any earlier copy.
-            var folder = Path.Combine(_bridge.GetProcedureFolderPath(report.ManProcId), AMAFileStorage.SentToCreditors.GetFolderName());
+            var folder = Path.Combine(_bridge.GetProcedureFolderPath(report.ManProcId), AMAFileStorage.Report.GetFolderName());
             var destPath = Path.Combine(folder, report.FileName+".pdf");
             File.Copy(pdfPath, destPath, true);
             File.Delete(pdfPath);
@@ -447,9 +447,9 @@ public class ReportSentCreditorsController : IReportSentCreditorsController, IDi
         var result = string.Empty;
         // A report still only Generated has no stored file; the empty path makes the caller stop
         // with a "no report in storage" error.
-        if (report.Status == ReportStatus.Generated)
+        if (report.Status == ReportStatus.Stored)
             return result;
-        var folder = Path.Combine(_bridge.GetProcedureFolderPath(report.ManProcId), AMAFileStorage.SentToCreditors.GetFolderName());
+        var folder = Path.Combine(_bridge.GetProcedureFolderPath(report.ManProcId), AMAFileStorage.Report.GetFolderName());
         result = Path.Combine(folder, report.FileName + ".doc");
         return result;
     }

@@ -76,9 +76,9 @@ namespace GARTARO.MassReport.Core.Services
         {
             foreach (Report report in reports)
             {
-                if (report.Status != ReportStatus.Aggreed)
+                if (report.Status != ReportStatus.Approved)
                 {
-                    report.Status = ReportStatus.Aggreed;
+                    report.Status = ReportStatus.Approved;
                     report.FileName = _reportPreviewBridge.SetFileName(report.ManProcId);
                     report.PeriodStartDate = QuarterHelper.GetQuarterByDate(DateTime.Now).StartDate;
                     report.PeriodEndDate = QuarterHelper.GetQuarterByDate(DateTime.Now).EndDate;

@@ -47,7 +47,7 @@ namespace OBVEVO.SharpUtils.Statistic
       /// Start has no effect on a running stopwatch, so all records share one clock that runs from
       /// the first start after the last RecordResult. Returns Guid.Empty when measuring is off.
       /// </summary>
-      public Guid StartSubprocess(Domain.ProcessTimeHelper.ProcessType type = Domain.ProcessTimeHelper.ProcessType.Login)
+      public Guid StartSubprocess(Domain.ProcessTimeHelper.ProcessType type = Domain.ProcessTimeHelper.ProcessType.None)
          {
          if (string.IsNullOrEmpty(m_Path))
             {
