@@ -1,5 +1,4 @@
 using GARTARO.MassReport.Interfaces;
-using GARTARO.WebView2Adapter.Helpers;
 using OBVEVO.WebForms.Helpers;
 using Newtonsoft.Json;
 using OBVEVO.Common;
@@ -250,10 +249,9 @@ namespace GARTARO.MassReport.Forms
             }
 
             ProgressFormShowMessage("Создаем объект Word...");
-            // Word is created through COM by class id and kept in a field. PrintReportInWord uses
+            // Word is created through COM and kept in a field. PrintReportInWord uses
             // the same instance, and KillWordObject quits and releases it.
-            _wordObject = (Microsoft.Office.Interop.Word.Application)Activator.CreateInstance(
-                Marshal.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+            _wordObject = (Microsoft.Office.Interop.Word.Application)Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
 
             // Word stays hidden while documents are built in the background.
             _wordObject.Visible = false;

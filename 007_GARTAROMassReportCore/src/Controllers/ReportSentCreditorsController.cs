@@ -437,7 +437,7 @@ public class ReportSentCreditorsController : IReportSentCreditorsController, IDi
             _bridge.ProgressFormShowMessage("Создаем объект Word...");
             // Word is created by COM class id so the interop type need not be registered by
             // ProgID; it stays hidden during conversion.
-            _wordApp = (Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+            _wordApp = (Application)Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
             _wordApp.Visible = false;
         }
     }

@@ -55,8 +55,7 @@ namespace GARTARO.MassReport.Core.Services
 
             try
             {
-                System.Type wordType = System.Type.GetTypeFromCLSID(new System.Guid("000209FF-0000-0000-C000-000000000046"));
-                Word._Application word = (Word._Application)System.Activator.CreateInstance(wordType);
+                Word._Application word = (Word._Application)Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
 
                 word.Visible = false;
                 wordApp = word;
