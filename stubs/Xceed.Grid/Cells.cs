@@ -278,6 +278,9 @@ namespace Xceed.Grid
 
         public DataCell(Column parentColumn) : base(parentColumn) { }
 
+        /// <summary>A cell the designer creates before Initialize names its column.</summary>
+        public DataCell() : base((Column)null) { }
+
         protected DataCell(DataCell template) : base(template) { }
 
         internal override void CopyValueFrom(Cell template)
@@ -349,6 +352,9 @@ namespace Xceed.Grid
         internal ColumnManagerCellMouseState mouseState;
 
         public ColumnManagerCell(Column parentColumn) : base(parentColumn) { }
+
+        /// <summary>A cell the designer creates before Initialize names its column.</summary>
+        public ColumnManagerCell() : base((Column)null) { }
 
         protected ColumnManagerCell(ColumnManagerCell template) : base(template) { }
 

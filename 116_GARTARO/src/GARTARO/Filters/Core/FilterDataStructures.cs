@@ -11,7 +11,6 @@ using System.Data.SqlClient;
 using OBVEVO.Common;
 using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.DataMap;
-using OBVEVO.Common.CS.SQLUtils;
 using OBVEVO.Common.CS.UI;
 using OBVEVO.Common.CS.UI.Controls;
 

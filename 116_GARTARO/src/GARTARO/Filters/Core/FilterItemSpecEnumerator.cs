@@ -31,7 +31,7 @@ namespace GARTARO.Filters.Core
 		public bool MoveNext()
 		{
 			// First call returns first; later calls follow next until null ends the walk.
-			current = (current == null) ? first : current.next;
+			current = (current == null) ? first : current._next;
 			return (current != null);
 		}
 	}

@@ -126,10 +126,10 @@ namespace GARTARO.Filters.Core
 			{
 				_first_subfilter = spec;
 			}
-			spec.NextSubFilter = null;
+			spec.parentSpecs = null;
 			if (_last_subfilter != null)
 			{
-				_last_subfilter.NextSubFilter = spec;
+				_last_subfilter.parentSpecs = spec;
 			}
 			_last_subfilter = spec;
 		}
@@ -885,7 +885,7 @@ namespace GARTARO.Filters.Core
 		}
 		public bool MoveNext()
 		{
-			cur = cur == null ? first : (SubFilter)cur.NextSubFilter;
+			cur = cur == null ? first : (SubFilter)cur.parentSpecs;
 			return cur != null;
 		}
 	}

@@ -257,6 +257,14 @@ namespace GARTARO.Filters.GUI
 		}
 
 		#region FilterList processing
+
+		/// <summary>
+		/// True when the list already holds a filter of that name (built-in or the user's).
+		/// </summary>
+		internal bool CheckName(string name)
+		{
+			return FilterNames != null && Array.IndexOf(FilterNames, name) >= 0;
+		}
 		
 		private string[] FilterNames
 		{

@@ -21,7 +21,7 @@ namespace GARTARO.Filters.Core.Zip
 			try{
 				// This is a process-wide setting for entry-name encoding, so it is set again on
 				// every call.
-				ZipConstants.DefaultCodePage = 866;
+				ZipStrings.CodePage = 866;
 				MemoryStream ms = new MemoryStream();
 				ZipOutputStream zos = new ZipOutputStream(ms);
 				zos.SetLevel(9);
@@ -54,7 +54,7 @@ namespace GARTARO.Filters.Core.Zip
 
 			if(buffer == null) return null;
 			try{
-				ZipConstants.DefaultCodePage = 866;
+				ZipStrings.CodePage = 866;
 				MemoryStream msZIP = new MemoryStream(buffer);
 				ZipInputStream zis = new ZipInputStream(msZIP);
 				ZipEntry theEntry;
