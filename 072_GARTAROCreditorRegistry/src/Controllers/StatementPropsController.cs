@@ -173,7 +173,7 @@ namespace GARTARO.CreditorRegistry.Controllers
             if (!_isCreditorStatementSaveStatisticsWereSent)
             {
                 _isCreditorStatementSaveStatisticsWereSent = true;
-                SendRAMSStatistics(DMStatisticSections.CreditorStatementSave);
+                SendRAMSStatistics(DMStatisticSections.RegistrySaveCreditorStatement);
             }
         }
 
@@ -189,7 +189,7 @@ namespace GARTARO.CreditorRegistry.Controllers
             if (newDataHash != _lastEfrsbDemandDataHash)
             {
                 _lastEfrsbDemandDataHash = newDataHash;
-                SendRAMSStatistics(DMStatisticSections.CreditorStatementEfrsbSave);
+                SendRAMSStatistics(DMStatisticSections.RegistryChangeEfrsbDemandData);
             }
         }
 
@@ -216,7 +216,7 @@ namespace GARTARO.CreditorRegistry.Controllers
             if (_lastRevocationDataHash != newDataHash)
             {
                 _lastRevocationDataHash = newDataHash;
-                SendRAMSStatistics(DMStatisticSections.ECreditorStatementReviewSave);
+                SendRAMSStatistics(DMStatisticSections.RegistryChangeRevocationFormData);
             }
         }
 
