@@ -36,7 +36,7 @@ Public Class MailOutCreator
         ' A failure for one recipient is logged and the loop goes on. Failures outside the loop
         ' are rethrown, wrapping the original exception.
         Try
-            _officialContacts = ContactBO.GetByTypeId(DBCommon.GetGuid(DBCommon.ContactType.ДолжностноеЛицо))
+            _officialContacts = ContactBO.GetByTypeId(DBCommon.GetGuid(DBCommon.ContactType.Tax))
             Dim manProcRow = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
             Dim index_mail_number As String = manProcRow.mask_mail_out
             Dim deptorrow = DeptorBO.GetById(manProcRow.deptor_id).Deptor(0)
@@ -303,7 +303,7 @@ Public Class MailOutCreator
                 If System.IO.File.Exists(attachedFilePath) Then
                     ' The folder is keyed by the row's mail_id before the row is saved, so
                     ' attachments match the record that is created later.
-                    Dim mailFolder = MailAttachmentFolder.GetPath(_manProcId, mailoutrow.mail_id, DBCommon.MailTypeEnum.Исходящий, True)
+                    Dim mailFolder = MailAttachmentFolder.GetPath(_manProcId, mailoutrow.mail_id, DBCommon.MailTypeEnum.MailOut, True)
                     Dim fileName = System.IO.Path.GetFileName(attachedFilePath)
                     ' On a name clash, the date and time are added and colons become dots.
                     ' Example: "act.pdf" becomes "act_<short date>_14.05.33.pdf".
