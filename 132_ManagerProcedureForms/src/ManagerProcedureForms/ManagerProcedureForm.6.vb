@@ -391,15 +391,15 @@ Partial Public Class ManagerProcedureForm
                                                                                   useTransaction, Nothing).Procedure(0)
         ' With no parent type, or a parent not listed here, commitment stays unset.
         If Not (getProc.Isparent_idNull) Then
-            If (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.BankrotKM) OrElse
-              getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ExFinan)) Then
+            If (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) OrElse
+              getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.AbsentDebtorNew)) Then
                 ccRow.commitment = "Вознаграждение конкурсного управляющего"
-            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.Overview)) Then
+            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ObservationNew)) Then
                 ccRow.commitment = "Вознаграждение временного управляющего"
-            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.Reorganization) OrElse
-                getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.LiquidationFL)) Then
+            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.PropertyRealization)) Then
                 ccRow.commitment = "Вознаграждение финансового управляющего"
-            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ExProduction)) Then
+            ElseIf (getProc.parent_id = Data.DBCommon.GetGuid(Data.DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
                 ccRow.commitment = "Вознаграждение внешнего управляющего"
             End If
         End If
@@ -414,10 +414,10 @@ Partial Public Class ManagerProcedureForm
         If _Lastname = String.Empty Then _Lastname = cdsTemp.Contact.Item(0).ContactFullName
         ' A court definition in either foundation gives the "Определение" wording. A decision is
         ' checked only on the manager-assignment foundation. Any other case leaves reason unset.
-        If (_generalTab2.BeginFoundation.FoundationType = Data.DBCommon.DocumentOnInproductionProcedure.DefinitionCourtAssingManadger OrElse _generalTab2.ManagerAssingFoundation.FoundationType = Data.DBCommon.DocumentOnInproductionProcedure.DefinitionCourtAssingManadger) Then
+        If (_generalTab2.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition OrElse _generalTab2.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition) Then
 
             ccRow.reason = "Определение " & _Lastname & " по делу № " & procedureRow.verdict_id & " от " & ccRow.claim_date
-        ElseIf (_generalTab2.ManagerAssingFoundation.FoundationType = Data.DBCommon.DocumentOnInproductionProcedure.Decision) Then
+        ElseIf (_generalTab2.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Solution) Then
             ccRow.reason = "Решение " & _Lastname & " по делу № " & procedureRow.verdict_id & " от " & ccRow.claim_date
         End If
 

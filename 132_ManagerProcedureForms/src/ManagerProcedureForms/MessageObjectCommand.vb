@@ -219,7 +219,7 @@ Namespace ManagerProcedureForms
                 mailId = mailInRow.mail_id
                 manProcId = mailInRow.manproc_id
                 If Not mailInRow.IsauthorNull Then authorId = mailInRow.author
-                MailType = OBVEVO.Data.DBCommon.MailTypeEnum.Mail
+                MailType = OBVEVO.Data.DBCommon.MailTypeEnum.MailIn
             Else
 
                 Dim MailOutDataTable As OBVEVO.Data.MailOutDS.MailOutDataTable = OBVEVO.Data.BO.MailOutBO.GetById(mailObjectId).MailOut
@@ -230,15 +230,15 @@ Namespace ManagerProcedureForms
                     mailId = MailOutRow.mail_id
                     manProcId = MailOutRow.manproc_id
                     If Not MailOutRow.IsauthorNull Then authorId = MailOutRow.author
-                    MailType = OBVEVO.Data.DBCommon.MailTypeEnum.Postal
+                    MailType = OBVEVO.Data.DBCommon.MailTypeEnum.MailOut
                 End If
             End If
 
             Select Case MailType
-                Case OBVEVO.Data.DBCommon.MailTypeEnum.Mail
+                Case OBVEVO.Data.DBCommon.MailTypeEnum.MailIn
                     Dim mailInForm As New MailOutProps.MailInPropsForm(manProcId, mailId, authorId, Guid.Empty, False)
                     mailInForm.ShowDialog(_mainForm)
-                Case OBVEVO.Data.DBCommon.MailTypeEnum.Postal
+                Case OBVEVO.Data.DBCommon.MailTypeEnum.MailOut
                     Dim mailOutForm As New MailOutProps.MailOutPropsForm(manProcId, mailId, authorId, Guid.Empty, False, False, Nothing, 0)
                     mailOutForm.ShowDialog(_mainForm)
             End Select
@@ -365,7 +365,7 @@ Namespace ManagerProcedureForms
             Dim procedureId As Guid = managerProcedureRow.procedure_id
             ' This procedure type stops here with an info message. Because of this, its Case in
             ' the template selection below is reached only through a parent procedure id.
-            If procedureId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AEProcedure) Then
+            If procedureId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                 OBVEVO.Common.Alert.Info(Nothing, "Формирование уведомлений из данного раздела находится в стадии разработки." & vbCrLf & "Перейдите в раздел Собрания, чтобы подготовить уведомления.")
 
                 Return
@@ -385,23 +385,23 @@ Namespace ManagerProcedureForms
             ' A procedure id that matches no case leaves T at Guid.Empty, and then no form is
             ' shown.
             Select Case parentProcId
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AuC),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ConvocationForAClaim)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.LaterMeeting)
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Restructuring),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Bankruptcy)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NewMeetingLaterReport)
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DFL),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CreationOfTheCreditorBody)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NewMeetingWithReplacement)
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PP),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ChangeOfMeetingAgenda)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.PostponementOfTheMeeting)
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DecisionOnAbsenceAMeeting)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.OBFIAVSM)
-                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.MeetingCancellation),
-                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AEProcedure)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotificationOfTheCourtsDecisionToCancel)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtor),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtorNew)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.SroCreditors)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Observation),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyNabludCreditor)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagement),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagementNew)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyRestructCreditor)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyBankrotCreditor)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyVneshCreditor)
+                Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization),
+                    OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor)
+                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyUippCreditor)
             End Select
             ' Any exception in this block, including one raised while the form is shown, is
             ' reported as a missing document template.

@@ -909,12 +909,12 @@ Partial Public Class ProcedureSelectForm
             If resultCourt.ProcedureType = Guid.Empty Then
                 If Not String.IsNullOrEmpty(procedure.Inn) Then
                     If procedure.Inn.Length = 12 Then
-                        resultCourt.ProcedureType = GetGuid(ManagerProcedureType.Realizatsiya_lichnogo_imushestva_grazhdanina)
+                        resultCourt.ProcedureType = GetGuid(ManagerProcedureType.PropertyRealization)
                     Else
-                        resultCourt.ProcedureType = GetGuid(ManagerProcedureType.Bankrotstvo_Yuridicheskogo_lica)
+                        resultCourt.ProcedureType = GetGuid(ManagerProcedureType.CompetitiveProceedingsNew)
                     End If
                 Else
-                    resultCourt.ProcedureType = GetGuid(ManagerProcedureType.Bankrotstvo_Yuridicheskogo_lica)
+                    resultCourt.ProcedureType = GetGuid(ManagerProcedureType.CompetitiveProceedingsNew)
                 End If
             End If
 
@@ -928,7 +928,7 @@ Partial Public Class ProcedureSelectForm
             resultCourt.FullFileName = Nothing
             resultCourt.CourtDocumentType = 4
             resultCourt.BeginFoundationType =
-                DocumentOnInproductionProcedure.Opredelenie_suda_o_vvedenii_protsedury
+                OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition
             resultCourt.ProjectGroupId = 1
             resultCourt.Debtor.Id = Guid.Empty
             resultCourt.Debtor.FullName = procedure.DebtorName
@@ -952,9 +952,9 @@ Partial Public Class ProcedureSelectForm
             resultCourt.Debtor.Snils = Nothing
 
             Dim physicalProcedures As Guid() = {
-                GetGuid(ManagerProcedureType.Upravlenie_lichnym_imushestvom_grazhdanina),
-                GetGuid(ManagerProcedureType.Realizatsiya_lichnogo_imushestva_grazhdanina),
-                GetGuid(ManagerProcedureType.Samoreguliruemaya_organizatsiya_upravlyauchih)
+                GetGuid(ManagerProcedureType.DebtRestructuring),
+                GetGuid(ManagerProcedureType.PropertyRealization),
+                GetGuid(ManagerProcedureType.DeceasedDebtor)
             }
 
             ' The physical flag follows the procedure type, not the INN length.
@@ -1080,10 +1080,10 @@ Partial Public Class ProcedureSelectForm
     Private Function fp_GetProcedureCost(procedureTypeId As Guid) As String
         ' Fees: "45000" for the validity review type, "25000" for the two individual property
         ' types, "30000" for every other type. Returned as text.
-        If procedureTypeId = GetGuid(ManagerProcedureType.Rassmotrenie_obosnovannosti_zayavleniya_o_priznanii_dolzhnika_bankrotom) Then
+        If procedureTypeId = GetGuid(ManagerProcedureType.ObservationNew) Then
             Return "45000"
-        ElseIf procedureTypeId = GetGuid(ManagerProcedureType.Realizatsiya_lichnogo_imushestva_grazhdanina) OrElse
-               procedureTypeId = GetGuid(ManagerProcedureType.Upravlenie_lichnym_imushestvom_grazhdanina) Then
+        ElseIf procedureTypeId = GetGuid(ManagerProcedureType.PropertyRealization) OrElse
+               procedureTypeId = GetGuid(ManagerProcedureType.DebtRestructuring) Then
             Return "25000"
         Else
             Return "30000"
@@ -1142,7 +1142,7 @@ Partial Public Class ProcedureSelectForm
     ''' <returns></returns>
     Private Function fp_GetContactFromProcedure(courtName As String) As ContactDS.ContactRow
         Dim contactList As ContactDS = ContactBO.GetContactByNameByType(courtName,
-                                                                        ContactType.Arbitrazhnyj_sud)
+                                                                        ContactType.Court)
         If contactList IsNot Nothing AndAlso contactList.Contact.Count > 0 Then
             Return contactList.Contact(0)
         End If
@@ -1150,7 +1150,7 @@ Partial Public Class ProcedureSelectForm
         'Если суд сокращенно 'АС ...' приводим его в форму 'Арбитражный суд ...' попробуем найти и его
         If courtName.Contains("АС") Then
             contactList = ContactBO.GetContactByNameByType(courtName.Replace("АС", "Арбитражный суд"),
-                                                           ContactType.Arbitrazhnyj_sud)
+                                                           ContactType.Court)
             If contactList IsNot Nothing AndAlso contactList.Contact.Count > 0 Then
                 Return contactList.Contact(0)
             End If
