@@ -5,9 +5,9 @@ using System . Text ;
 using System . Threading . Tasks ;
 using valvinia . db ;
 
-using valvinia . mod . rsks . bind_gartaro ;
+using valvinia . mod . soldebex . bind_gartaro ;
 
-namespace valvinia . rsks . test . bind {
+namespace valvinia . soldebex . test . bind {
 public partial class Tested_over_gartaro_db : System . MarshalByRefObject , IМетоды , valvinia . mod . bind_gartaro . IГенератор_документов , System . IDisposable {
 
 /// <summary>
@@ -17,7 +17,7 @@ public partial class Tested_over_gartaro_db : System . MarshalByRefObject , IМ�
 public torlavan . models . Publication GetPublication ( string procedure_id , string section_id , string ptype ) {
 // Asks for a one-row cap; top and limit are placed before the column list and after the order by,
 // so whichever one the database dialect uses applies.
-db.top_limit (
+d.top_limit (
 1 ,
 out var top ,
 out var limit
@@ -82,7 +82,7 @@ var SQL_request = $@"
             ;";
 
 // The parameter name must match @procedure_id, which the query text takes from nameof.
-var rows = connection.execute_query (
+var rows = c.execute_query (
 SQL_request ,
 new {
 procedure_id = pk

@@ -2,8 +2,9 @@ using System;
 using Npgsql;
 using System.Data;
 using System.Text;
+using valvinia.retp.item_groups;
 
-namespace valvinia.alravio
+namespace valvinia.retp
 {
     public partial class КМ_для_торгов
     {

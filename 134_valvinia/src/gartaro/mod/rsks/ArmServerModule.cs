@@ -39,7 +39,7 @@ namespace gartaro.mod.rsks
                 using(var s = new valvinia.mod.Modules.disposable("rsks")) {
                     // The binding must be assigned to the module before rsksFunction runs, because
                     // the module reaches the case database only through it.
-                    var tAMA = new ts.Tested_over_ama_db(x, new KommersantHeaderProvider(_kommersantMessageProvider), _procedureFilter, new FunctionMarker(_functionMarkerFunc), _documentGenerator);
+                    var tAMA = new ts.Tested_over_gartaro_db(x, new KommersantHeaderProvider(_kommersantMessageProvider), _procedureFilter, new FunctionMarker(_functionMarkerFunc), _documentGenerator);
                     var module = ((valvinia.mod.soldebex.IModule)(object)s.module);
                     module.связь_с_LORDATEC = (valvinia.mod.soldebex.bind_gartaro.IМетоды)tAMA;
                     return rsksFunction(module);
@@ -98,15 +98,15 @@ namespace gartaro.mod.rsks
         #region IFunctionMarker Members
 
         /// <summary>
-        /// ARM records 454 and REPORT records 455; any other mark type records nothing.
+        /// CommitInPau records 454 and Sign records 455; any other mark type records nothing.
         /// </summary>
         public void Mark(valvinia.mod.soldebex.bind_gartaro.MarkType markType)
         {
-            if(markType == valvinia.mod.soldebex.bind_gartaro.MarkType.ARM)  {
+            if(markType == valvinia.mod.soldebex.bind_gartaro.MarkType.CommitInPau)  {
                 _functionMarkerFunc(454);
             }
 
-            if (markType == valvinia.mod.soldebex.bind_gartaro.MarkType.REPORT)
+            if (markType == valvinia.mod.soldebex.bind_gartaro.MarkType.Sign)
             {
                 _functionMarkerFunc(455);
             }

@@ -7,9 +7,11 @@ using log4net;
 
 using SCS = System.Configuration;
 
-namespace valvinia.mod.alravio.bind_ama
+using valvinia.mod.alravio.bind_ama;
+
+namespace valvinia.mod.alravio.bind_gartaro
 {
-public partial class Tested_over_ama_db : MarshalByRefObject, valvinia.mod.alravio.bind_ama.IМетоды, IDisposable, IМетоды_работы_с_фотографиями
+public partial class Tested_over_gartaro_db : MarshalByRefObject, valvinia.mod.alravio.bind_ama.IМетоды, IDisposable, IМетоды_работы_с_фотографиями
 {
     /// <summary>
     /// Returns one debtor looked up by tax number; throws unless exactly one Deptor row matches, so

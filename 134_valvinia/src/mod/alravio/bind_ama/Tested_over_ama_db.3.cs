@@ -3,19 +3,21 @@ using System.Linq;
 using valvinia.db;
 using ama = valvinia;
 
-namespace valvinia.mod.alravio.bind_ama
+using valvinia.mod.alravio.bind_ama;
+
+namespace valvinia.mod.alravio.bind_gartaro
 {
-    public partial class Tested_over_ama_db : MarshalByRefObject, IМетоды, IDisposable, IМетоды_работы_с_фотографиями
+    public partial class Tested_over_gartaro_db : MarshalByRefObject, IМетоды, IDisposable, IМетоды_работы_с_фотографиями
     {
         public debtor.Bank_account[ ] получить_информацию_о_банковских_счетах_должника( string ИНН_должника)
 		{
 			// The bank name, BIK and correspondent account are read from the contact's lastname,
 			// firstname and middlename columns. Only the bank_name alias goes through
-			// escape_identifier.
+			// e().
 			string query=
 				    @"select 
                 a.account, a.account_form, a.account_type,
-                c.lastname as " + escape_identifier( "bank_name") + @", c.firstname as bik, c.middlename as corr_account
+                c.lastname as " + e( "bank_name") + @", c.firstname as bik, c.middlename as corr_account
             from (Deptor as d
             inner join DeptorAccount a on d.deptor_id=a.deptor_id)
             inner join Contact c on c.contact_id=a.account_contact_id

@@ -3,9 +3,11 @@ using System.Linq;
 using System.Runtime.CompilerServices;
 using valvinia.db;
 
-namespace valvinia.mod.alravio.bind_ama
+using valvinia.mod.alravio.bind_ama;
+
+namespace valvinia.mod.alravio.bind_gartaro
 {
-    public partial class Tested_over_ama_db: MarshalByRefObject, IМетоды, IDisposable
+    public partial class Tested_over_gartaro_db: MarshalByRefObject, IМетоды, IDisposable
         , IМетоды_работы_с_фотографиями
 	{
 		protected IConnection m_connection;
@@ -13,7 +15,7 @@ namespace valvinia.mod.alravio.bind_ama
 		private const int MaxFullPathLength = 260;
 		private const long MaxManualPhotoFileSizeBytes = 5242880L;
 
-		public Tested_over_ama_db( IConnection connection )
+		public Tested_over_gartaro_db( IConnection connection )
 		{
 			this.m_connection = connection;
 		}

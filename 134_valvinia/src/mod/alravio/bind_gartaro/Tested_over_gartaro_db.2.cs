@@ -5,6 +5,8 @@ using System.Linq;
 using valvinia.mod.evrono;
 using valvinia.mod.alravio.procedure;
 
+using valvinia.mod.alravio.bind_ama;
+
 namespace valvinia.mod.alravio.bind_gartaro
 {
     public partial class Tested_over_gartaro_db : MarshalByRefObject, IМетоды, IDisposable, IМетоды_работы_с_фотографиями

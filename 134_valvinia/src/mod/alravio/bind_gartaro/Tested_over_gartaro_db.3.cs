@@ -20,9 +20,11 @@ using sys=Microsoft.VisualBasic.Interaction;
 using System.Runtime.Remoting.Messaging;
 using System.Dynamic;
 
+using valvinia.mod.alravio.bind_ama;
+
 namespace valvinia.mod.alravio.bind_gartaro
 {
-	public partial class Tested_over_gartaro_db: MarshalByRefObject, valvinia.mod.alravio.IМетоды, IDisposable, IМетоды_работы_с_фотографиями
+	public partial class Tested_over_gartaro_db: MarshalByRefObject, valvinia.mod.alravio.bind_ama.IМетоды, IDisposable, IМетоды_работы_с_фотографиями
 	{
 		/// <summary>
 		/// Builds the pledge holder list for one item. A name found in the JSON wins and yields
@@ -49,10 +51,10 @@ namespace valvinia.mod.alravio.bind_gartaro
 			if (!string.IsNullOrEmpty(имя))
 			{
 				// A missing claim id is stored as an empty string, not null.
-				l.Add(new valvinia.mod.alravio.debtor.КМ.ОЗалогодержателе() { gartaro_id = gartaroId ?? "", ИНН = инн, наименование = имя });
+				l.Add(new valvinia.mod.alravio.debtor.КМ.ОЗалогодержателе() { ama_id = gartaroId ?? "", ИНН = инн, наименование = имя });
 				return l;
 			}
-			if (!string.IsNullOrEmpty(gartaroId) || IsTrue(this.GetRowValue(row, "item_deposit")))
+			if (!string.IsNullOrEmpty(gartaroId) || IsTrue(GetRowValue(row, "item_deposit")))
 			{
 				// The search may run with a null or empty claim id when only item_deposit is set.
 				foreach (var z in this.найти_залогодержателей_в_ртк(gartaroId, Convert.ToString(GetRowValue(row, "item_id"))))

@@ -5,6 +5,8 @@ using System.Data.OleDb;
 using System.Linq;
 using System.Web.Script.Serialization;
 
+using valvinia.mod.alravio.bind_ama;
+
 namespace valvinia.mod.alravio.bind_gartaro
 {
     public partial class Tested_over_gartaro_db : MarshalByRefObject, IМетоды, IDisposable, IМетоды_работы_с_фотографиями
@@ -69,9 +71,9 @@ namespace valvinia.mod.alravio.bind_gartaro
 
                         AddPledgeHolder(result, new valvinia.mod.alravio.debtor.КМ.ОЗалогодержателе
                         {
-                            gartaro_id = Convert.ToString(this.GetRowValue(row, "claim_id", "contact_id")) ?? "",
+                            ama_id = Convert.ToString(GetRowValue(row, "claim_id", "contact_id")) ?? "",
                             наименование = name,
-                            ИНН = Convert.ToString(this.GetRowValue(row, "inn"))
+                            ИНН = Convert.ToString(GetRowValue(row, "inn"))
                         });
                     }
                 }

@@ -9,6 +9,8 @@ using qualavik.obledor;
 using Npgsql;
 using NpgsqlTypes;
 
+using valvinia.mod.alravio.bind_ama;
+
 namespace valvinia.mod.alravio.bind_gartaro {
     public partial class Tested_over_gartaro_db : MarshalByRefObject, IМетоды, IDisposable, IМетоды_работы_с_фотографиями {
         /// <summary>

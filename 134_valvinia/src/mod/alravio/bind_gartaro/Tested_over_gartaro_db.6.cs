@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 
+using valvinia.mod.alravio.bind_ama;
+
 namespace valvinia.mod.alravio.bind_gartaro
 {
     public partial class Tested_over_gartaro_db

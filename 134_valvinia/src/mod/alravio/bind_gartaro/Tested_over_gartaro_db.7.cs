@@ -13,9 +13,11 @@ using log4net;
 
 
 // Пространство имен
+using valvinia.mod.alravio.bind_ama;
+
 namespace valvinia.mod.alravio.bind_gartaro
 {
-    public partial class Tested_over_gartaro_db : MarshalByRefObject, valvinia.mod.alravio.bind_gartaro.IМетоды, IDisposable, valvinia.mod.alravio.bind_gartaro.IМетоды_работы_с_фотографиями
+    public partial class Tested_over_gartaro_db : MarshalByRefObject, valvinia.mod.alravio.bind_ama.IМетоды, IDisposable, valvinia.mod.alravio.bind_ama.IМетоды_работы_с_фотографиями
     {
         private static log4net.ILog log = log4net.LogManager.GetLogger(typeof(Tested_over_gartaro_db));
 

@@ -8,12 +8,14 @@ using System.Web.Script.Serialization;
 
 
 
-using Rows = gartaro.utility2.Rows;
 
 
 using gartaro;
+using valvinia.mod.alravio.debtor.КМ;
 using valvinia.retp;
 
+
+using valvinia.mod.alravio.bind_ama;
 
 namespace valvinia.mod.alravio.bind_gartaro
 {
@@ -122,7 +124,7 @@ namespace valvinia.mod.alravio.bind_gartaro
 
 					Учётная_единица dt = new Учётная_единица()
 					{
-						gartaro_id = row.item_id.ToString(),
+						ama_id = row.item_id.ToString(),
 						наименование = row.name,
 						краткоеОписание = краткоеОписание,
 						полноеОписание = полноеОписание,

@@ -1,8 +1,12 @@
+using valvinia.mod.alravio.debtor.КМ;
+using valvinia.mod.alravio.debtor.КМ.select2;
 using valvinia.retp;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Web.Script.Serialization;
+using valvinia.mod.alravio.bind_ama;
+
 namespace valvinia.mod.alravio.bind_gartaro
 {
   public partial class Tested_over_gartaro_db : MarshalByRefObject, IМетоды, IDisposable, IМетоды_работы_с_фотографиями
@@ -152,7 +156,7 @@ namespace valvinia.mod.alravio.bind_gartaro
           {
             описание = $"(залог) {описание}";
             var текст_залога = залогодержатели
-              .Select(x => x.краткое_описание_залогодержателя)
+              .Select(x => x.наименование)
               .Where(x => !string.IsNullOrWhiteSpace(x))
               .ToList();
             if(текст_залога.Count > 0)
@@ -174,7 +178,7 @@ namespace valvinia.mod.alravio.bind_gartaro
           {
             описание = $"(залог) {описание}";
             var текст_залога = залогодержатели
-              .Select(x => x.краткое_описание_залогодержателя)
+              .Select(x => x.наименование)
               .Where(x => !string.IsNullOrWhiteSpace(x))
               .ToList();
             if(текст_залога.Count > 0)
@@ -197,7 +201,7 @@ namespace valvinia.mod.alravio.bind_gartaro
           text = описание,
           data = new Учётная_единица()
           {
-            gartaro_id = r.item_id.ToString(),
+            ama_id = r.item_id.ToString(),
             наименование = r.name,
             краткоеОписание = описание,
             полноеОписание = описание_дополненное,
@@ -228,7 +232,7 @@ namespace valvinia.mod.alravio.bind_gartaro
             text = name,
             data = new Учётная_единица()
             {
-              gartaro_id = r.id.ToString(),
+              ama_id = r.id.ToString(),
               наименование = name,
               краткоеОписание = name,
               полноеОписание = name,

@@ -1,6 +1,7 @@
 using valvinia.db;
 using valvinia.mod.bind_gartaro;
 using valvinia.mod.soldebex.bind_gartaro;
+using IМетоды = valvinia.mod.soldebex.bind_gartaro.IМетоды;
 using System;
 using System.Data;
 using System.Linq;

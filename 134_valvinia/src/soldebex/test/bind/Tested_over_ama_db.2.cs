@@ -3,7 +3,7 @@ using System.Data;
 
 namespace valvinia.soldebex.test.bind
 {
-    public partial class Tested_over_ama_db : MarshalByRefObject, valvinia.mod.soldebex.bind_gartaro.IМетоды, valvinia.mod.bind_gartaro.IГенератор_документов, IDisposable
+    public partial class Tested_over_gartaro_db : MarshalByRefObject, valvinia.mod.soldebex.bind_gartaro.IМетоды, valvinia.mod.bind_gartaro.IГенератор_документов, IDisposable
     {
         /// <summary>
         /// Inserts the manager as a new person contact and returns the generated identifier. A

@@ -1,6 +1,8 @@
 using valvinia.db;
 using valvinia.mod;
 using valvinia.mod.bind_gartaro;
+using valvinia.mod.soldebex.bind_gartaro;
+using IМетоды = valvinia.mod.soldebex.bind_gartaro.IМетоды;
 using valvinia.mod.soldebex.models.documents;
 using torlavan;
 using System;
@@ -15,7 +17,7 @@ using System.IO;
 
 namespace valvinia.soldebex.test.bind
 {
-  public partial class Tested_over_ama_db : MarshalByRefObject, IМетоды, IГенератор_документов, IDisposable
+  public partial class Tested_over_gartaro_db : MarshalByRefObject, IМетоды, IГенератор_документов, IDisposable
   {
     private static int GetMpType(string rawProcedureType)
     {
@@ -126,7 +128,7 @@ namespace valvinia.soldebex.test.bind
 
     public torlavan.models.AccountPublicationResult AccountPublication(string procedure_id, string date_time, string newspaper_no, string post_no, string message)
     {
-      _functionMarker.Mark(MarkType.Unmarked);
+      _functionMarker.Mark(MarkType.CommitInPau);
       var procId = Guid.Parse(procedure_id);
       d.top_limit(1, out var top, out var limit);
 

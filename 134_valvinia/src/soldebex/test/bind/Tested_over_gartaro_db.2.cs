@@ -4,6 +4,7 @@ using System.Collections.Generic;
 using valvinia.db;
 using valvinia.mod.bind_gartaro;
 using valvinia.mod.soldebex.bind_gartaro;
+using IМетоды = valvinia.mod.soldebex.bind_gartaro.IМетоды;
 using torlavan.models;
 
 namespace valvinia.soldebex.test.bind
@@ -55,7 +56,7 @@ namespace valvinia.soldebex.test.bind
         /// </summary>
         public Signature GetSignature(string ИНН)
         {
-            _functionMarker.Mark(MarkType.task_execute);
+            _functionMarker.Mark(MarkType.Sign);
 
             var rows_manager = c.execute_query(
             @"

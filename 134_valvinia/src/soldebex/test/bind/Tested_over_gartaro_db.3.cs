@@ -4,6 +4,7 @@ using valvinia.mod.soldebex.bind_gartaro;
 namespace valvinia.soldebex.test.bind
 {
     using valvinia.mod.bind_gartaro;
+    using IМетоды = valvinia.mod.soldebex.bind_gartaro.IМетоды;
 
     /// <summary>
     /// Class Tested_over_gartaro_db.

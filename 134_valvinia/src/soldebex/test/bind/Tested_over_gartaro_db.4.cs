@@ -2,6 +2,7 @@ using System;
 using valvinia.db;
 using valvinia.mod.bind_gartaro;
 using valvinia.mod.soldebex.bind_gartaro;
+using IМетоды = valvinia.mod.soldebex.bind_gartaro.IМетоды;
 using log4net;
 
 namespace valvinia.soldebex.test.bind {

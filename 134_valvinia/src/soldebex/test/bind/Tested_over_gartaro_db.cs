@@ -47,6 +47,11 @@ namespace valvinia.soldebex.test.bind {
 
         }
 
+        /// <summary>A document the module generated for a procedure it already knows goes to that procedure's file store as is.</summary>
+        public virtual void учесть_сгенерированный_документ(IПроцедура процедура, string локальный_путь_к_файлу_в_файловом_хранилище_процедуры, string file_body_html, bool открыть_UI = false) {
+            _documentGenerator.сохранение_документа_в_фх(процедура, локальный_путь_к_файлу_в_файловом_хранилище_процедуры, file_body_html, null);
+        }
+
         /// <summary>
         /// For "mdb" the GUID is inlined as "{...}" text instead of a parameter name; any other
         /// RDBMS gets the parameter name back and must bind the value itself.
@@ -101,7 +106,7 @@ namespace valvinia.soldebex.test.bind {
             // Filter conditions are ANDed; with no filters the query has no where clause and
             // returns every procedure, newest start first.
             if (_procedureFilter.LoadProceduresByClosed != ProceduresCloseTypes.All) {
-                if (_procedureFilter.LoadProceduresByClosed == ProceduresCloseTypes.OnlyOpened) {
+                if (_procedureFilter.LoadProceduresByClosed == ProceduresCloseTypes.OnlyOpen) {
                     nameFilters.Add("mp.closed = False");
                 } else {
                     nameFilters.Add("mp.closed = True");

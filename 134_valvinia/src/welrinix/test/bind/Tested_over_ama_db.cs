@@ -16,41 +16,23 @@ using torlavan.models.manager;
 
 using System.Security.Cryptography;
 
+using valvinia.mod.welrinix.bind_gartaro;
 using valvinia.mod.bind_gartaro;
+using IМетоды = valvinia.mod.welrinix.bind_gartaro.IМетоды;
 
-
-using amod_rsks_seed = amod_resk_seed;
-
-#if uses_amod_rosa
-using amod_rosa_seed = amod_resk_seed;
-#endif
-
-#if uses_amod_rmyf
-using amod_rmyf_seed = amod_resk_seed;
-#endif
-
-#if uses_amod_resk
-using amod_resk_seed = amod_resk_seed;
-#endif
-
-using amod_dev_seed = amod_ama_seed;
-
-#if uses_amod_evrono
-using amod_evrono_seed = amod_resk_seed;
-#endif
 
 using valvinia.db;
 
 
 namespace valvinia.welrinix.test.bind
 {
-  public partial class Tested_over_ama_db :
+  public partial class Tested_over_gartaro_db :
     MarshalByRefObject, IМетоды, IГенератор_документов, IDisposable
   {
 #region методы IМетоды
     public virtual ManagerInfo GetManagerInfo( string managerInn )
     {
-      _functionMarker.Mark( MarkType.public_over_bd );
+      _functionMarker.Mark( MarkType.GetManagerInfo );
 
       ManagerInfo manager_info = new ManagerInfo(  );
 

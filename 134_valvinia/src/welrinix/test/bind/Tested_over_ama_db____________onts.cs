@@ -2,16 +2,17 @@ namespace valvinia.welrinix.test.bind
 {
     using System;
     using System.Collections.Generic;
+    using valvinia.mod.welrinix.bind_gartaro;
     using bdl = valvinia.mod;
     using System.Security.Cryptography.X509Certificates;
     using System.Linq;
     using log4net;
 
-    partial class Tested_over_ama_db
+    partial class Tested_over_gartaro_db
         : MarshalByRefObject
         , bdl.bind_gartaro.IГенератор_документов
     {
-        private static ILog log = LogManager.GetLogger(typeof(Tested_over_ama_db));
+        private static ILog log = LogManager.GetLogger(typeof(Tested_over_gartaro_db));
 
         private static string NormalizeString(string str)
         {
@@ -53,7 +54,7 @@ namespace valvinia.welrinix.test.bind
 
         public torlavan.models.certificate.CertificateInfo GetSigningCerts(bool ignoreValidation)
         {
-            _functionMarker.Mark(MarkType.Mark_GetSigningCerts);
+            _functionMarker.Mark(MarkType.GetCertificateList);
 
             using (var store = GetCertificateStore())
             {
@@ -130,7 +131,7 @@ namespace valvinia.welrinix.test.bind
 
         public virtual void на_генерацию_документа(torlavan.models.documents.DocumentInfo document)
         {
-            _functionMarker.Mark(MarkType.Mark_на_генерацию_документа);
+            _functionMarker.Mark(MarkType.SaveToFileStorage);
             // тут мы просто обертка, которая вычисляет правильную процедуру
             // и ама, чтобы на их основе сделать обычный вызов старого интерфейса
 
@@ -182,6 +183,12 @@ namespace valvinia.welrinix.test.bind
             _documentGenerator.на_генерацию_документа(процедура, локальный_путь_к_файлу_в_файловом_хранилище_процедуры, document.file_body_html, document.file_body);
         }
 
+        /// <summary>A document the module generated for a procedure it already knows goes to that procedure's file store as is.</summary>
+        public virtual void учесть_сгенерированный_документ(bdl.IПроцедура процедура, string локальный_путь_к_файлу_в_файловом_хранилище_процедуры, string file_body_html, bool открыть_UI = false)
+        {
+            _documentGenerator.на_генерацию_документа(процедура, локальный_путь_к_файлу_в_файловом_хранилище_процедуры, file_body_html, null);
+        }
+
         public void OpenLink(string url)
         {
             try
@@ -196,11 +203,11 @@ namespace valvinia.welrinix.test.bind
                 if ((uri.Uri.LocalPath.Trim('/') == "ui.php")
                     && uri.Query.Contains("sitting"))
                 {
-                    _functionMarker.Mark(MarkType.Mark_ОткрытьВБраузере_SITTING);
+                    _functionMarker.Mark(MarkType.OpenParticipantAccount);
                 }
                 else
                 {
-                    _functionMarker.Mark(MarkType.Mark_ОткрытьВБраузере);
+                    _functionMarker.Mark(MarkType.OpenUnknownLink);
                 }
             }
             catch (Exception e)

@@ -75,7 +75,7 @@ namespace valvinia.welrinix.test.bind
 
 			// The identifiers go in as query parameters rather than being spliced into the text;
 			// the property names must match the @ names in the query.
-			Rows debtorInfos = db.execute_query(query, new
+			Rows debtorInfos = c.execute_query(query, new
 			{
 				deptor_inn = debtorInn,
 				deptor_ogrn = deptorOgrn,
@@ -95,7 +95,7 @@ namespace valvinia.welrinix.test.bind
 				CaseNumber = debtor_rec.verdict_id,       //бронь
 				Inn = debtor_rec.deptor_inn,               //бронь
 				ArbitrManagerID = debtor_rec.manager_id.ToString(),    //бронь
-				procedure_short_name = debtor_rec.procedure_short_name,
+				code_mptype = debtor_rec.procedure_short_name,
 				debtor = new torlavan.models.procedure.Debtor() //DEBTOR
 				{
 					Inn = NormalizeString(debtor_rec.deptor_inn),                           //бронь

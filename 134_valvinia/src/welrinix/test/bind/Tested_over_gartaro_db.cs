@@ -7,6 +7,7 @@ namespace valvinia.welrinix.test.bind
     using valvinia.db;
     using valvinia.mod.welrinix.bind_gartaro;
     using valvinia.mod.bind_gartaro;
+    using IМетоды = valvinia.mod.welrinix.bind_gartaro.IМетоды;
 
     public partial class Tested_over_gartaro_db : MarshalByRefObject, IМетоды, IГенератор_документов, IDisposable
     {
@@ -86,7 +87,7 @@ namespace valvinia.welrinix.test.bind
 
         public virtual torlavan.models.dosign.SignatureResult DoSigning(torlavan.models.dosign.FileInfo fileInfo)
         {
-            _functionMarker.Mark(MarkType.BeginEvent);
+            _functionMarker.Mark(MarkType.DoSigning);
 
             using (X509Store certStore = GetCertificateStore())
             {
@@ -129,9 +130,8 @@ namespace valvinia.welrinix.test.bind
                 }
                 catch
                 {
-                    // The end mark is written only on failure; a successful return leaves
-                    // BeginEvent unpaired.
-                    _functionMarker.Mark(MarkType.EndEvent);
+                    // A failed signing is counted apart from the signing itself.
+                    _functionMarker.Mark(MarkType.SignError);
 
                     throw;
                 }
