@@ -584,10 +584,14 @@ namespace Interop.Datamart
         MailProcessEVRONO,
         SignSelectedEVRONO,
         SignAllEVRONO,
+        SignNotificationsEVRONO,
+        // the special-account application (rosa): the bank agreed, topped up, opened the accounts
+        ManagerAppRMAgreed,
+        ManagerAppRSFilled,
         /// <summary>
         /// Last member. Because values are assigned by counting, a new action appended after this
         /// one takes the next value automatically.
         /// </summary>
-        SignNotificationsEVRONO
+        ManagerAppRMRSOpened
     }
 }

@@ -105,48 +105,49 @@ namespace gartaro.mod.modules.rpss
         }
 
         /// <summary>
-        /// Several request types share one letter type (two map to ОЗЗ, two to ОРСП), so this
-        /// mapping cannot be inverted. Any new RequestTypeEnum value must be added here, or Map
-        /// throws.
+        /// Several request types share one letter type (the real-estate pair goes to Росреестр, the
+        /// two funds to СФР, accounts and EGRUL to ФНС), so this mapping cannot be inverted. A request
+        /// type with no addressee kind here makes Map throw.
         /// </summary>
         private static readonly Dictionary<RequestTypeEnum, valvinia.mod.rpss.Тип_письма> _mapping = new Dictionary<RequestTypeEnum, valvinia.mod.rpss.Тип_письма>
         {
-            { RequestTypeEnum.cert_solvent, valvinia.mod.rpss.Тип_письма.ЗРВ },
-            { RequestTypeEnum.crdr, valvinia.mod.rpss.Тип_письма.ИНН },
-            { RequestTypeEnum.zags_death, valvinia.mod.rpss.Тип_письма.ОЗЗ },
-            { RequestTypeEnum.paym_tax, valvinia.mod.rpss.Тип_письма.ОЗЗ },
-            { RequestTypeEnum.buh, valvinia.mod.rpss.Тип_письма.ОЗН },
-            { RequestTypeEnum.zags_excerpt_contract, valvinia.mod.rpss.Тип_письма.ОЗО },
-            { RequestTypeEnum.zags_excerpt_family_r, valvinia.mod.rpss.Тип_письма.ОЗП },
-            { RequestTypeEnum.verif, valvinia.mod.rpss.Тип_письма.ОПРФ },
-            { RequestTypeEnum.tax_debts, valvinia.mod.rpss.Тип_письма.ОРЗФ },
-            { RequestTypeEnum.tax_chi, valvinia.mod.rpss.Тип_письма.ОРСП },
-            { RequestTypeEnum.term_soc_paim_like_bankruptcy, valvinia.mod.rpss.Тип_письма.ПЗН },
-            { RequestTypeEnum.border, valvinia.mod.rpss.Тип_письма.ПГУ },
-            { RequestTypeEnum.supporting_documents, valvinia.mod.rpss.Тип_письма.ПР },
-            { RequestTypeEnum.inn, valvinia.mod.rpss.Тип_письма.РНИ },
-            { RequestTypeEnum.svidetelstvo_ooo, valvinia.mod.rpss.Тип_письма.РОО },
-            { RequestTypeEnum.zags_info_no_record, valvinia.mod.rpss.Тип_письма.РЗ },
-            { RequestTypeEnum.tax_debts_inn, valvinia.mod.rpss.Тип_письма.РЗФ },
-            { RequestTypeEnum.ostanovka_ras_schetov, valvinia.mod.rpss.Тип_письма.РС },
-            { RequestTypeEnum.zags_record_death, valvinia.mod.rpss.Тип_письма.РЗаг },
-            { RequestTypeEnum.pasport, valvinia.mod.rpss.Тип_письма.РП },
-            { RequestTypeEnum.pfr22, valvinia.mod.rpss.Тип_письма.ОПФР },
-            { RequestTypeEnum.other_letter, valvinia.mod.rpss.Тип_письма.ППДУ },
-            { RequestTypeEnum.zags_excerpt_birth, valvinia.mod.rpss.Тип_письма.ЗАГС },
-            { RequestTypeEnum.gibdd, valvinia.mod.rpss.Тип_письма.ГИБДД },
-            { RequestTypeEnum.gims, valvinia.mod.rpss.Тип_письма.ГИМС },
-            { RequestTypeEnum.rosreestr, valvinia.mod.rpss.Тип_письма.ОРР },
-            { RequestTypeEnum.tax_chi_inn, valvinia.mod.rpss.Тип_письма.ОРСП },
-            { RequestTypeEnum.unknown, valvinia.mod.rpss.Тип_письма.Прочее }
+            { RequestTypeEnum.SecuritiesRegistrar, valvinia.mod.rpss.Тип_письма.регистратор_ценных_бумаг },
+            { RequestTypeEnum.Administration, valvinia.mod.rpss.Тип_письма.администрация },
+            { RequestTypeEnum.Depositary, valvinia.mod.rpss.Тип_письма.депозитарий },
+            { RequestTypeEnum.CKKI, valvinia.mod.rpss.Тип_письма.ЦККИ },
+            { RequestTypeEnum.BKI, valvinia.mod.rpss.Тип_письма.БКИ },
+            { RequestTypeEnum.UVM, valvinia.mod.rpss.Тип_письма.УВМ },
+            { RequestTypeEnum.Pawnshop, valvinia.mod.rpss.Тип_письма.ломбард },
+            { RequestTypeEnum.EmploymentService, valvinia.mod.rpss.Тип_письма.Служба_занятости },
+            { RequestTypeEnum.NSIS, valvinia.mod.rpss.Тип_письма.АО_НСИС },
+            { RequestTypeEnum.Regardie, valvinia.mod.rpss.Тип_письма.Росгвардия },
+            { RequestTypeEnum.BTI, valvinia.mod.rpss.Тип_письма.БТИ },
+            { RequestTypeEnum.Rospatent, valvinia.mod.rpss.Тип_письма.Роспатент },
+            { RequestTypeEnum.Aviation, valvinia.mod.rpss.Тип_письма.Росавиация },
+            { RequestTypeEnum.Transport, valvinia.mod.rpss.Тип_письма.ГИБДД },
+            { RequestTypeEnum.GIMS, valvinia.mod.rpss.Тип_письма.ГИМС },
+            { RequestTypeEnum.Gostekhnadzor, valvinia.mod.rpss.Тип_письма.Гостехнадзор },
+            { RequestTypeEnum.RegistryOffice, valvinia.mod.rpss.Тип_письма.ЗАГС },
+            { RequestTypeEnum.Account, valvinia.mod.rpss.Тип_письма.ФНС },
+            { RequestTypeEnum.EGRUL, valvinia.mod.rpss.Тип_письма.ФНС },
+            { RequestTypeEnum.SFR, valvinia.mod.rpss.Тип_письма.СФР },
+            { RequestTypeEnum.SocialInsurance, valvinia.mod.rpss.Тип_письма.СФР },
+            { RequestTypeEnum.PensionFund, valvinia.mod.rpss.Тип_письма.СФР },
+            { RequestTypeEnum.Rosimushchestvo, valvinia.mod.rpss.Тип_письма.Росимущество },
+            { RequestTypeEnum.RealEstate, valvinia.mod.rpss.Тип_письма.Росреестр },
+            { RequestTypeEnum.NotificationInFederalRegistrationService, valvinia.mod.rpss.Тип_письма.Росреестр },
+            { RequestTypeEnum.Bailiffs, valvinia.mod.rpss.Тип_письма.ССП },
+            { RequestTypeEnum.Debtor, valvinia.mod.rpss.Тип_письма.должник },
+            { RequestTypeEnum.Employer, valvinia.mod.rpss.Тип_письма.работодатель },
+            { RequestTypeEnum.EGRN, valvinia.mod.rpss.Тип_письма.ЕГРН },
+            { RequestTypeEnum.EGRN_FULL, valvinia.mod.rpss.Тип_письма.ЕГРН }
         };
 
         internal static valvinia.mod.rpss.Тип_письма Map(this RequestTypeEnum source)
         {
             if (_mapping.TryGetValue(source, out var result))
                 return result;
-            // A request type with no entry fails the whole send; unknown is mapped explicitly, so
-            // this is the only failure path.
+            // A request type with no entry fails the whole send.
             throw new ArgumentException($"Не найден маппинг для {source}", nameof(source));
         }
     }

@@ -43,31 +43,31 @@ namespace gartaro.mod.modules.rpss
         /// </summary>
         private static LetterTracking.Status MapStatus(valvinia.mod.rpss.Статус_отправки status)
         {
-            // Maps status values one to one.
+            // Maps status values one to one (both enums hold the service's status codes).
             switch (status)
             {
-                case valvinia.mod.rpss.Статус_отправки.сформирован:
-                    return LetterTracking.Status.Сформирован;
-                case valvinia.mod.rpss.Статус_отправки.в_подготовке:
-                    return LetterTracking.Status.ВПодготовке;
-                case valvinia.mod.rpss.Статус_отправки.принят:
-                    return LetterTracking.Status.Принят;
-                case valvinia.mod.rpss.Статус_отправки.готовится_к_отправке:
-                    return LetterTracking.Status.ГотовитсяКОтправке;
-                case valvinia.mod.rpss.Статус_отправки.передано_в_почтовое_отделение:
-                    return LetterTracking.Status.ПереданоВПочтовоеОтделение;
-                case valvinia.mod.rpss.Статус_отправки.ошибка:
-                    return LetterTracking.Status.Ошибка;
-                case valvinia.mod.rpss.Статус_отправки.передано_в_почту_рф:
-                    return LetterTracking.Status.ПереданоВПочтуРФ;
-                case valvinia.mod.rpss.Статус_отправки.письмо_не_подписано:
-                    return LetterTracking.Status.ПисьмоНеПодписано;
-                case valvinia.mod.rpss.Статус_отправки.в_архиве:
-                    return LetterTracking.Status.ВАрхиве;
+                case valvinia.mod.rpss.Статус_отправки.неизвестный:
+                    return LetterTracking.Status.Unknown;
+                case valvinia.mod.rpss.Статус_отправки.в_ожидании_отправки:
+                    return LetterTracking.Status.Pending;
+                case valvinia.mod.rpss.Статус_отправки.передано_в_ИС_ЭПС:
+                    return LetterTracking.Status.SubmittedToEPS;
+                case valvinia.mod.rpss.Статус_отправки.ошибка_при_отправке:
+                    return LetterTracking.Status.SendError;
+                case valvinia.mod.rpss.Статус_отправки.принято_в_обработку:
+                    return LetterTracking.Status.Accepted;
+                case valvinia.mod.rpss.Статус_отправки.в_обработке:
+                    return LetterTracking.Status.Processing;
+                case valvinia.mod.rpss.Статус_отправки.доставлено_электронно:
+                    return LetterTracking.Status.DeliveredElectronically;
+                case valvinia.mod.rpss.Статус_отправки.направлено_на_печать:
+                    return LetterTracking.Status.SentToPrint;
+                case valvinia.mod.rpss.Статус_отправки.ошибка_при_обработке:
+                    return LetterTracking.Status.ProcessingError;
                 default:
-                    // Any unlisted status is reported as Сформирован, so a new service status
-                    // looks like a freshly created letter.
-                    return LetterTracking.Status.Сформирован;
+                    // Any unlisted status is reported as Pending, so a new service status
+                    // looks like a letter not yet sent.
+                    return LetterTracking.Status.Pending;
             }
         }
     }

@@ -14,6 +14,7 @@ using gartaro_tests.retp_common_tests;
 using Newtonsoft.Json.Linq;
 using OBVEVO.Reports.BO;
 using valvinia.mod.alravio.lot;
+using valvinia.mod.alravio.bind_ama;
 
 
 namespace valvinia.mod.alravio.bind_gartaro

@@ -15,7 +15,7 @@ namespace valvinia.mod.alravio.binded
         /// <summary>
         /// Calls without a procedure pass Guid.Empty as the current procedure id.
         /// </summary>
-        protected static string InvokeRetpMethod(string connection_string, Func<bind_ama.Tested_over_ama_db, string> retpFunction)
+        protected static string InvokeRetpMethod(string connection_string, Func<bind_gartaro.Tested_over_gartaro_db, string> retpFunction)
         {
             return InvokeRetpMethod(connection_string, Guid.Empty, retpFunction);
         }
@@ -23,11 +23,11 @@ namespace valvinia.mod.alravio.binded
         private static string InvokeRetpMethod(
             string connection_string,
             Guid current_manproc_id,
-            Func<bind_ama.Tested_over_ama_db, string> retpFunction)
+            Func<bind_gartaro.Tested_over_gartaro_db, string> retpFunction)
         {
             return valvinia.mod.alravio.Module.InvokeRetpMethod(
                 connection_string,
-                connection => new bind_ama.Методы(connection, current_manproc_id),
+                connection => new bind_gartaro.Методы(connection, current_manproc_id),
                 retpFunction);
         }
 
@@ -194,9 +194,9 @@ namespace valvinia.mod.alravio.binded
             valvinia.mod.alravio.bind_ama.ИдентификаторыПроцедуры ids = null;
             InvokeRetpMethod(connection_string, методы_lordatec =>
             {
-                // The cast assumes the factory always builds bind_ama.Методы, which holds for the
+                // The cast assumes the factory always builds bind_gartaro.Методы, which holds for the
                 // factory in this class.
-                ids = ((valvinia.mod.alravio.bind_ama.Методы)методы_lordatec).найти_процедуру_по_инн(managerInn, debtorInn);
+                ids = ((valvinia.mod.alravio.bind_gartaro.Методы)методы_lordatec).найти_процедуру_по_инн(managerInn, debtorInn);
                 return null;
             });
             return ids;
@@ -206,7 +206,7 @@ namespace valvinia.mod.alravio.binded
         {
             return InvokeRetpMethod(connection_string, методы_lordatec =>
             {
-                ((valvinia.mod.alravio.bind_ama.Методы)методы_lordatec).сгенерировать_документ_торгов(documentInfoJson, userId);
+                ((valvinia.mod.alravio.bind_gartaro.Методы)методы_lordatec).сгенерировать_документ_торгов(documentInfoJson, userId);
                 // A fixed success body is returned; any failure surfaces as an exception from the
                 // generator, not as ok false.
                 return "{\"ok\":true}";

@@ -1,5 +1,5 @@
 using System;
-using OBVEVO.Data.DeptorDS;
+using static OBVEVO.Data.DeptorDS;
 
 namespace valvinia.mod.obledor.bind_ama
 {

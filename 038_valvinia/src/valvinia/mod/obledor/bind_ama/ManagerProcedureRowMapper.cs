@@ -1,5 +1,5 @@
 using System;
-using OBVEVO.Data.ManagerProcedureDS;
+using static OBVEVO.Data.ManagerProcedureDS;
 
 namespace valvinia.mod.obledor.bind_ama
 {

@@ -1,5 +1,5 @@
 using System.Linq;
-using OBVEVO.Data.ManagerDS;
+using static OBVEVO.Data.ManagerDS;
 
 namespace valvinia.mod.obledor.bind_ama
 {

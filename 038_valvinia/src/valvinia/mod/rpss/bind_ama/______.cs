@@ -3,7 +3,7 @@ using OBVEVO.Common;
 
 namespace valvinia.mod.rpss.bind_ama
 {
-    public class Методы : valvinia.mod.rpss.Tested_over_ama_db
+    public class Методы : valvinia.mod.rpss.bind_ama.Tested_over_ama_db
     { 
         public override string url_сервиса_rpss()
         {

@@ -6,7 +6,7 @@ using valvinia.mod.rsem.bind_ama;
 
 namespace valvinia.mod.rsem.bind_ama
 {
-    public class Методы : valvinia.mod.rsem.Tested_over_ama_db
+    public class Методы : valvinia.mod.rsem.bind_ama.Tested_over_ama_db
     {
         private readonly Dictionary<string, string> _appSettings;
         private readonly IModuleRsemBridge _bridge;

@@ -1,5 +1,5 @@
 using valvinia.mod.bind_ama;
-using valvinia.mod.soldebex.bind_ama;
+using valvinia.mod.soldebex.bind_gartaro;
 using System.IO;
 
 namespace valvinia.mod.soldebex.binded

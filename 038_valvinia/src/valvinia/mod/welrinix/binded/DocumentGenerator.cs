@@ -1,4 +1,4 @@
-using valvinia.mod.welrinix.bind_ama;
+using valvinia.mod.welrinix.bind_gartaro;
 using valvinia.mod.bind_ama;
 
 namespace valvinia.mod.welrinix.binded

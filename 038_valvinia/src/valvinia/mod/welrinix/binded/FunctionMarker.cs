@@ -1,4 +1,4 @@
-using valvinia.mod.welrinix.bind_ama;
+using valvinia.mod.welrinix.bind_gartaro;
 using Interop.Datamart;
 using System.Collections.Generic;
 
@@ -18,12 +18,12 @@ namespace valvinia.mod.welrinix.binded
             // Mark.
             _statisticMap = new Dictionary<MarkType, DMStatisticSections>
             {
-                { MarkType.Section2, DMStatisticSections.ДС_BuildingPrivatization_PreExam_TECH },
-                { MarkType.Section3, DMStatisticSections.ДС_BuildingPrivatization_PreExamRej_TECH },
-                { MarkType.Section4, DMStatisticSections.ДС_BuildingPrivatization_PaymentRequisites_TECH },
-                { MarkType.Section7, DMStatisticSections.ДС_BuildingPrivatization_PassageOrder_TECH },
-                { MarkType.Section10, DMStatisticSections.ДС_BuildingPrivatization_Distribution_TECH },
-                { MarkType.Additional, DMStatisticSections.ДС_BuildingPrivatization_SalesInvites_TECH },
+                { MarkType.SignError, DMStatisticSections.ReskSignError },
+                { MarkType.DoSigning, DMStatisticSections.ReskElectronicSign },
+                { MarkType.GetCertificateList, DMStatisticSections.ReskСertificatesList },
+                { MarkType.SaveToFileStorage, DMStatisticSections.ReskStoreDocuments },
+                { MarkType.OpenParticipantAccount, DMStatisticSections.ReskParticipantAccount },
+                { MarkType.OpenUnknownLink, DMStatisticSections.RESKOpenUnknownLink },
             };
         }
 

@@ -1,4 +1,4 @@
-using valvinia.mod.welrinix.bind_ama;
+using valvinia.mod.welrinix.bind_gartaro;
 using Interop.Datamart;
 using OBVEVO.Common;
 
