@@ -149,6 +149,8 @@ Public MustInherit Class TableAdapterBase
             parameter.Value = value
             If TypeOf value Is Guid Then parameter.DbType = DbType.Guid
             If TypeOf value Is Byte Then parameter.DbType = DbType.Int16 : parameter.Value = CShort(DirectCast(value, Byte))
+            ' A text value goes untyped, so PostgreSQL takes it as the column's own type (a number kept as text in a row).
+            If TypeOf value Is String AndAlso TypeOf parameter Is Npgsql.NpgsqlParameter Then DirectCast(parameter, Npgsql.NpgsqlParameter).NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Unknown
             command.Parameters.Add(parameter)
         Next
         Return command
