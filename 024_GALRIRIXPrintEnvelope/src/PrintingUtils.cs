@@ -65,6 +65,14 @@ namespace GALRIRIX.PrintEnvelope
 		/// <returns>Положение и размери области печати.</returns>
 		public static RectangleF GetPrintableArea(Graphics g)
 		{
+			// GDI exists on Windows only; elsewhere (Mono) the page the graphics draws on is the printable area.
+			if (Environment.OSVersion.Platform != PlatformID.Win32NT)
+			{
+				RectangleF page = g.VisibleClipBounds;
+				PointF[] corners = { page.Location, new PointF(page.Right, page.Bottom) };
+				g.TransformPoints(System.Drawing.Drawing2D.CoordinateSpace.Device, System.Drawing.Drawing2D.CoordinateSpace.Page, corners);
+				return RectangleF.FromLTRB(corners[0].X / g.DpiX, corners[0].Y / g.DpiY, corners[1].X / g.DpiX, corners[1].Y / g.DpiY);
+			}
 			IntPtr hdc = g.GetHdc();
 			int offsetXInPixels = PrintingUtils.GetDeviceCaps(hdc, (int) PrintingUtils.GetDeviceCapsIndex.PHYSICALOFFSETX);
 			int offsetYInPixels = PrintingUtils.GetDeviceCaps(hdc, (int) PrintingUtils.GetDeviceCapsIndex.PHYSICALOFFSETY);
