@@ -145,8 +145,8 @@ Module EnvelopeBuilder
       ' Requires the manager row to exist, since it supplies every sender address field.
       Dim pRow = ManagerBO.GetById(managerGuid).Manager(0)
 
-      If procedureGuid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Sobranie_Reestrodershatelei) OrElse
-         procedureGuid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Sobranie_Uchreditelei) Then
+      If procedureGuid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) OrElse
+         procedureGuid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
          Data.FromName = GetSenderName(managerGuid, procedureGuid, debtor, Padezh.Impetious)
          Data.FromNameGenitive = Data.FromName
          Data.FromNameDative = GetSenderName(managerGuid, procedureGuid, debtor, Padezh.Dative)
@@ -356,7 +356,7 @@ Module EnvelopeBuilder
       Dim result As New GALRIRIX.PrintEnvelope.Data
       ' Only contact persons are declined into the dative. Other contact types print shortname, or
       ' lastname when shortname is empty, unchanged.
-      If MailOut.type_id = DBCommon.GetGuid(DBCommon.ContactType.ContactPerson) Then
+      If MailOut.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
          Dim name = MailOut.lastname & " " & MailOut.firstname & " " & MailOut.middlename
          result.ToName = AddFIOIfExist(name)
       Else

@@ -269,21 +269,21 @@ namespace GARTARO.Data.CS.EFRSB
         {
             switch (type)
             {
-                case ManagerProcedureType.GrazhdanBankruptcy:
-                case ManagerProcedureType.FirmBankruptcy:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     return "Реализация имущества";
-                case ManagerProcedureType.DolzhnikMirovoeSoglashenie:
+                case ManagerProcedureType.DebtRestructuring:
                     return "Реструктуризация долгов";
-                case ManagerProcedureType.FirmObservationStage:
-                case ManagerProcedureType.FirmObservationStage2:
+                case ManagerProcedureType.Observation:
+                case ManagerProcedureType.ObservationNew:
                     return "Наблюдение";
-                case ManagerProcedureType.LikvidationProcedureFirm:
-                case ManagerProcedureType.RealiazaciaImyshestvaFirm:
-                case ManagerProcedureType.DiskvalifikatsiaFirm:
-                case ManagerProcedureType.ParticularStage:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.AbsentDebtor:
+                case ManagerProcedureType.AbsentDebtorNew:
                     return "Конкурсное производство";
-                case ManagerProcedureType.FinansozoFirm:
-                case ManagerProcedureType.VneshneeUpravlenie:
+                case ManagerProcedureType.ExternalManagement:
+                case ManagerProcedureType.ExternalManagementNew:
                     return "Внешнее управление";
                 default:
                     return string.Empty;
@@ -400,7 +400,7 @@ namespace GARTARO.Data.CS.EFRSB
             // All creditor-type contacts are loaded once and used only to flag second-queue claims
             // held by people.
             List<ContactDS.ContactRow> creditorsPhysical = ContactBO.GetByTypeId(
-                    DBCommon.GetGuid(DBCommon.ContactType.Creditor)).Contact.ToList();
+                    DBCommon.GetGuid(DBCommon.ContactType.Person)).Contact.ToList();
             foreach (CreditorClaimRow claim in claims)
             {
                 CreditorClaimInfo info = new CreditorClaimInfo();
@@ -534,7 +534,7 @@ namespace GARTARO.Data.CS.EFRSB
                 // Cash and deposited funds report their item sum and no assessed value; every
                 // other group reports book and assessed prices.
                 if (balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Deposited) ||
-                            balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Cash))
+                            balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets))
                 {
                     balance.BalanceSum = item.item_sum;
                 }
@@ -608,7 +608,7 @@ namespace GARTARO.Data.CS.EFRSB
             {
                 ItemListInfo deptorInfo = new ItemListInfo();
                 deptorInfo.Name = debt.DebitorName;
-                deptorInfo.ItemTypeId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Debitor);
+                deptorInfo.ItemTypeId = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt);
                 deptorInfo.BalanceSum = debt.IsSummNull() ? 0 : debt.Summ;
                 deptorInfo.AssessedSum = debt.IsDebtValueNull() ? 0 : debt.DebtValue;
                 deptorInfo.IsNotIncluded = debt.not_included;
@@ -644,7 +644,7 @@ namespace GARTARO.Data.CS.EFRSB
                 PhysicalItemListInfo deptorInfo = new PhysicalItemListInfo
                 {
                     Name = string.Format("Дебиторская задолженность {0}", row.DebitorName),
-                    ItemTypeId = DBCommon.GetGuid(DBCommon.SystemItemGroups.Debitor),
+                    ItemTypeId = DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt),
                     AssessedSum = row.IsDebtValueNull() ? 0 : row.DebtValue,
                     ResidualSum = row.Summ,
                     IsNotIncluded = row.not_included,
@@ -687,7 +687,7 @@ namespace GARTARO.Data.CS.EFRSB
             if (item.is_personal)
             {
                 var group = GetPersonalItemGroup(item.group_id);
-                if (group == SystemPersonalItemGroups.DebtorAccounts)
+                if (group == SystemPersonalItemGroups.Cash)
                 {
                     var json = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.json);
                     if (json.ContainsKey("not_included"))
@@ -718,7 +718,7 @@ namespace GARTARO.Data.CS.EFRSB
                 var json = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.json);
                 switch (personalGroup)
                 {
-                    case SystemPersonalItemGroups.CreditOrgBills:
+                    case SystemPersonalItemGroups.Receivables:
                         // Vid 0 means account funds and any other number means cash; a non-numeric
                         // vid falls back to the group name, and a missing vid leaves the name
                         // empty.
@@ -742,7 +742,7 @@ namespace GARTARO.Data.CS.EFRSB
                             }
                         }
                         break;
-                    case SystemPersonalItemGroups.CommercialOrgPart:
+                    case SystemPersonalItemGroups.Shares:
                         if (json.ContainsKey("short_name"))
                         {
                             result = $"Акции и иное участие в коммерческих организациях {json["short_name"].ToString()}";
@@ -752,7 +752,7 @@ namespace GARTARO.Data.CS.EFRSB
                             result = $"Акции и иное участие в коммерческих организациях";
                         }
                         break;
-                    case SystemPersonalItemGroups.DebtorAccounts:
+                    case SystemPersonalItemGroups.Cash:
                         result = $"Дебиторская задолженность {item.name}";
                         break;
                     default:
@@ -762,7 +762,7 @@ namespace GARTARO.Data.CS.EFRSB
             }
             else
             {
-                if (item.group_id == GetGuid(SystemItemGroups.Cash))
+                if (item.group_id == GetGuid(SystemItemGroups.CashAssets))
                 {
                     // type6 0 is the cash desk, 1 is current accounts, and anything else is other
                     // funds.
@@ -800,9 +800,9 @@ namespace GARTARO.Data.CS.EFRSB
                 var json = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.json);
                 switch (personalGroup)
                 {
-                    case SystemPersonalItemGroups.Estate:
-                    case SystemPersonalItemGroups.Vehicles:
-                    case SystemPersonalItemGroups.DebtorAccounts:
+                    case SystemPersonalItemGroups.ImmovableProperty:
+                    case SystemPersonalItemGroups.MovableProperty:
+                    case SystemPersonalItemGroups.Cash:
                         // Acquisition cost applies only to estate, vehicles and receivables; an
                         // unparsable cost leaves 0.
                         if (json.ContainsKey("cost"))
@@ -810,7 +810,7 @@ namespace GARTARO.Data.CS.EFRSB
                         balance.DeterminedByAUSum = item.price_manager;
                         balance.AssessedSum = item.price_estimation;
                         break;
-                    case SystemPersonalItemGroups.CreditOrgBills:
+                    case SystemPersonalItemGroups.Receivables:
                         if (json.ContainsKey("valuta"))
                         {
                             // Only rouble accounts get a residual sum; in other currencies the
@@ -844,7 +844,7 @@ namespace GARTARO.Data.CS.EFRSB
             }
             else
             {
-                if (balance.ItemTypeId == GetGuid(SystemItemGroups.Cash))
+                if (balance.ItemTypeId == GetGuid(SystemItemGroups.CashAssets))
                 {
                     // Cash counts toward the residual only in roubles, compared case-insensitively
                     // after ToLower.
@@ -880,7 +880,7 @@ namespace GARTARO.Data.CS.EFRSB
                 var json = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.json);
                 switch (personalGroup)
                 {
-                    case SystemPersonalItemGroups.Estate:
+                    case SystemPersonalItemGroups.ImmovableProperty:
                         Dictionary<string, object> address = new Dictionary<string, object>();
                         if (json.ContainsKey("address"))
                         {
@@ -926,7 +926,7 @@ namespace GARTARO.Data.CS.EFRSB
                             info.Append($"площадь: {json["area"].ToString()} кв.м.");
                         }
                         break;
-                    case SystemPersonalItemGroups.Vehicles:
+                    case SystemPersonalItemGroups.MovableProperty:
                         int type;
                         if (json.ContainsKey("type") && !string.IsNullOrEmpty(json["type"].ToString()) &&
                             int.TryParse(json["type"].ToString(), out type))
@@ -950,7 +950,7 @@ namespace GARTARO.Data.CS.EFRSB
                             info.Append($"год изготовления: {json["year"].ToString()}");
                         }
                         break;
-                    case SystemPersonalItemGroups.CreditOrgBills:
+                    case SystemPersonalItemGroups.Receivables:
                         int vid;
                         if (json.ContainsKey("vid") && int.TryParse(json["vid"].ToString(), out vid))
                         {
@@ -1000,7 +1000,7 @@ namespace GARTARO.Data.CS.EFRSB
                             }
                         }
                         break;
-                    case SystemPersonalItemGroups.CommercialOrgPart:
+                    case SystemPersonalItemGroups.Shares:
                         if (json.ContainsKey("inn") && !string.IsNullOrEmpty(json["inn"].ToString()))
                         {
                             info.Append($"ИНН организации: {json["inn"].ToString()}");
@@ -1030,7 +1030,7 @@ namespace GARTARO.Data.CS.EFRSB
                             info.Append($"Номинальная стоимость: {json["proportion_nominal"].ToString()}");
                         }
                         break;
-                    case SystemPersonalItemGroups.SecuritiesOnBank:
+                    case SystemPersonalItemGroups.OtherSecurities:
                         if (json.ContainsKey("person_released_security") && !string.IsNullOrEmpty(json["person_released_security"].ToString()))
                         {
                             info.Append($"Лицо, выпустившее ценную бумагу: {json["person_released_security"].ToString()}");
@@ -1052,7 +1052,7 @@ namespace GARTARO.Data.CS.EFRSB
                             info.Append($"общее количество: {json["total"].ToString()}");
                         }
                         break;
-                    case SystemPersonalItemGroups.ValuablePropertyItem:
+                    case SystemPersonalItemGroups.ValuableProperty:
                         int valuableType;
                         if (json.ContainsKey("type") && !string.IsNullOrEmpty(json["type"].ToString()) &&
                             int.TryParse(json["type"].ToString(), out valuableType))
@@ -1060,13 +1060,13 @@ namespace GARTARO.Data.CS.EFRSB
                             info.Append($"Вид имущества: {GetValuablePropertyItemGroupName(valuableType)}");
                         }
                         break;
-                    case SystemPersonalItemGroups.DebtorAccounts:
+                    case SystemPersonalItemGroups.Cash:
                         if (json.ContainsKey("foundation") && !string.IsNullOrEmpty(json["foundation"].ToString()))
                         {
                             info.Append($"Основания возникновения: {json["foundation"].ToString()}");
                         }
                         break;
-                    case SystemPersonalItemGroups.IntellectualProperty:
+                    case SystemPersonalItemGroups.MeansOfIndividualization:
                         // Intellectual property always gets the same fixed text, whatever its JSON
                         // holds.
                         info.Append("Исключительные права на результаты интеллектуальной деятельности и приравненные к ним средства индивидуализации");
@@ -1121,7 +1121,7 @@ namespace GARTARO.Data.CS.EFRSB
                         info.Append($"год выпуска: {item.made_year}");
                     }
                 }
-                else if(item.group_id == GetGuid(SystemItemGroups.Cash))
+                else if(item.group_id == GetGuid(SystemItemGroups.CashAssets))
                 {
                     info.Append(item.name);
                     // Cash notes always start with the item name; non-rouble cash also gets its

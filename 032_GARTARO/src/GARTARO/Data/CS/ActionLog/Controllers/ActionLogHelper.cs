@@ -116,7 +116,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             AssetsTag assetsTag;
             // The tag column is converted through its string form. A value that does not parse, or
             // NONE, yields no subgroup line.
-            if (Enum.TryParse(itemRow.tag.ToString(), out assetsTag) && assetsTag != AssetsTag.NONE)
+            if (Enum.TryParse(itemRow.tag.ToString(), out assetsTag) && assetsTag != AssetsTag.None)
             {
                 LogDescriptionHelper.AppendSeparated(sb, "Подгруппа: {0}", CodeAndDescriptionAttribute.GetDescription(assetsTag));
             }
@@ -1265,11 +1265,11 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             Enum.TryParse(moveSortCore, out type);
             switch (type)
             {
-                case AccountTypeEnum.Primary:
+                case AccountTypeEnum.Main:
                     return "Основной";
-                case AccountTypeEnum.Makings:
+                case AccountTypeEnum.Earnest:
                     return "Задатки";
-                case AccountTypeEnum.Mortgage:
+                case AccountTypeEnum.Pledge:
                     return "Залоговый";
                 case AccountTypeEnum.RewardAU:
                     return "Вознаграждение АУ";

@@ -749,10 +749,10 @@ namespace GARTARO.Data.CS.ProcedureRegister.DAO
 
                     // Only for this procedure type does appointFoundation copy the begin
                     // foundation. Every other type stores Undefined.
-                    if (man.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Наблюдение))
+                    if (man.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
                         command.Parameters.Add(CreateParameter(command, "@appointFoundation", DbType.Int16, man.BeginFoundationType));
                     else
-                        command.Parameters.Add(CreateParameter(command, "@appointFoundation", DbType.Int16, DBCommon.DocumentOnInproductionProcedure.Undefined));
+                        command.Parameters.Add(CreateParameter(command, "@appointFoundation", DbType.Int16, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention));
 
                     // Saving through this method always marks the procedure as open.
                     command.Parameters.Add(CreateParameter(command, "@closed", DbType.Boolean, false));
