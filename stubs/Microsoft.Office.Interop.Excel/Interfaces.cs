@@ -16,6 +16,7 @@ namespace Microsoft.Office.Interop.Excel
         bool DisplayAlerts { get; set; }
         bool ScreenUpdating { get; set; }
         Window ActiveWindow { get; }
+        Microsoft.Office.Core.LanguageSettings LanguageSettings { get; }
         void Quit();
     }
     [ComImport, Guid("1bcc171b-1779-b352-7771-fc272f5d341c")]
@@ -56,6 +57,7 @@ namespace Microsoft.Office.Interop.Excel
         Range Columns { get; }
         Range Rows { get; }
         Range get_Range(object Cell1, [Optional] object Cell2);
+        Range UsedRange { get; }
         void Activate();
         void Delete();
     }
@@ -69,6 +71,7 @@ namespace Microsoft.Office.Interop.Excel
         dynamic Formula { get; set; }
         int Row { get; }
         int Column { get; }
+        Worksheet Worksheet { get; }
         int Count { get; }
         Range Cells { get; }
         Range Rows { get; }

@@ -29,6 +29,7 @@ namespace Microsoft.Office.Interop.Excel
         public bool DisplayAlerts { get; set; } = true;
         public bool ScreenUpdating { get; set; } = true;
         public Window ActiveWindow { get; } = new WindowImpl();
+        public Microsoft.Office.Core.LanguageSettings LanguageSettings { get; } = new Microsoft.Office.Core.LanguageSettings();
         public void Quit() => _workbooks.All.Clear();
     }
 
@@ -147,6 +148,9 @@ namespace Microsoft.Office.Interop.Excel
         public Range Columns => new RangeImpl(this, 1, 1, 1048576, 16384, RangeKind.Columns);
         public Range Rows => new RangeImpl(this, 1, 1, 1048576, 16384, RangeKind.Rows);
         public Range get_Range(object Cell1, [Optional] object Cell2) => RangeImpl.Span(this, Cell1, Cell2);
+        /// <summary>The rectangle from the first to the last filled cell (A1 on an empty sheet).</summary>
+        public Range UsedRange => Values.Count == 0 ? new RangeImpl(this, 1, 1, 1, 1)
+            : new RangeImpl(this, Values.Keys.Min(k => k.Row), Values.Keys.Min(k => k.Column), Values.Keys.Max(k => k.Row), Values.Keys.Max(k => k.Column));
 
         public void Activate()
         {
@@ -267,6 +271,7 @@ namespace Microsoft.Office.Interop.Excel
         public dynamic Formula { get => Value; set => Value = value; }
         public int Row => Top;
         public int Column => Left;
+        public Worksheet Worksheet => Sheet;
         public int Count => _kind == RangeKind.Columns ? Right - Left + 1 : _kind == RangeKind.Rows ? Bottom - Top + 1 : (Bottom - Top + 1) * (Right - Left + 1);
         public Range Cells => new RangeImpl(Sheet, Top, Left, Bottom, Right);
         public Range Rows => new RangeImpl(Sheet, Top, Left, Bottom, Right, RangeKind.Rows);

@@ -108,7 +108,7 @@ Namespace Interop
          Try
             ' The application object is kept in an Object field, so the calls made on it below are
             ' late-bound. Any failure to create it is logged and rethrown as ApplicationException.
-            _ExcelObj = DirectCast(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("00024500-0000-0000-C000-000000000046"))), Excel.Application)
+            _ExcelObj = DirectCast(Interaction.CreateObject("Excel.Application"), Excel.Application)
             'COM-объект EXCEL
             _ExcelObj.Visible = False 'make the excel invisible from the user
             _Log.Debug("Create COM object")
@@ -145,7 +145,7 @@ Namespace Interop
 
             Dim objWorkBooks As Object = _ExcelObj.Workbooks
             _ExcelBook = DirectCast(objWorkBooks.GetType().InvokeMember("Open", _
-                                    BindingFlags.InvokeMethod, _
+                                    BindingFlags.InvokeMethod Or BindingFlags.OptionalParamBinding, _
                                     Nothing, _
                                     _ExcelObj.Workbooks, _
                                     arrParams, _
@@ -202,13 +202,13 @@ Namespace Interop
                                                     _ExcelBook,
                                                     New Object() {False, Missing.Value, Missing.Value},
                                                     m_CultureInfo)
-                  Marshal.ReleaseComObject(_ExcelBook)
+                  If Marshal.IsComObject(_ExcelBook) Then Marshal.ReleaseComObject(_ExcelBook)
                   _ExcelBook = Nothing
                End If
 
 
                _ExcelObj.Quit()
-               Marshal.ReleaseComObject(_ExcelObj)
+               If Marshal.IsComObject(_ExcelObj) Then Marshal.ReleaseComObject(_ExcelObj)
                _ExcelObj = Nothing
                ' The sheet reference is only dropped, not released separately.
                _ExcelSheet = Nothing
