@@ -42,7 +42,7 @@ Public Class BaseXceedListControl
         Refresh()
     End Sub
     Public m_QSearchEnabled As Boolean = True
-    Protected GridInf As GARTARO.Common.CS.USettings.GridSettings = Nothing
+    Protected GridInf As OBVEVO.Common.CS.USettings.GridSettings = Nothing
     Protected DataSource As Object = Nothing
 
 
@@ -52,7 +52,7 @@ Public Class BaseXceedListControl
     ''' reads the grid's columns. SetEvents adds handlers without removing earlier ones, so
     ''' calling this again on the same control stacks the handlers.
     ''' </summary>
-    Public Overridable Sub DataLoad(ByVal gridInf As GARTARO.Common.CS.USettings.GridSettings _
+    Public Overridable Sub DataLoad(ByVal gridInf As OBVEVO.Common.CS.USettings.GridSettings _
                        , ByVal controller As IController _
                        , ByVal dataSource As Object _
                        , Optional ByVal QSearchEnabled As Boolean = True)
@@ -84,7 +84,7 @@ Public Class BaseXceedListControl
     Protected Sub SetEvents()
         For Each cell As Cell In DataRowTemplate1.Cells
             AddHandler cell.DoubleClick, AddressOf OnDoubleClick
-            AddHandler cell.Click, AddressOf OnClick
+            AddHandler cell.Click, Sub(sender As Object, e As EventArgs) OnClick(sender, DirectCast(e, MouseEventArgs))
             AddHandler cell.MouseMove, AddressOf OnResize
             AddHandler cell.MouseMove, AddressOf OnMoveHover
             AddHandler cell.MouseLeave, AddressOf OnMoveHover
@@ -211,7 +211,7 @@ Public Class BaseXceedListControl
         If e.Button = MouseButtons.Left Then
             Grid.SelectedRows.Add(CType(sender, Cell).ParentRow)
             If Grid.SelectedRows.Count > 1 Then
-                Dim rows As ReadOnlyDataRowList
+                Dim rows As Xceed.Grid.Collections.ReadOnlyDataRowList
                 Dim indexStart As Integer
                 Dim indexEnd As Integer
                 rows = Grid.GetSortedDataRows(True)

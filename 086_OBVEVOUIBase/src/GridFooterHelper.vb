@@ -48,7 +48,7 @@ Partial Public Class GridFooterHelper
         Dim res As Xceed.Grid.Group = Nothing
         ' Each level searches only the subgroups of the group matched one level up; a miss at any
         ' level ends the walk with Nothing.
-        For Each item In _listParents
+        For Each item As Object In _listParents
             res = FindGroup(groups, item)
             If res Is Nothing Then
                 Exit For

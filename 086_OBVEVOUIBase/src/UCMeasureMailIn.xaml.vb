@@ -1,6 +1,6 @@
 Public Class UCMeasureMailIn
 
-    Public Sub Init(ByVal mailIn As GARTARO.Domain.Procedures.MeasureMailReply)
+    Public Sub Init(ByVal mailIn As OBVEVO.Domain.Procedures.MeasureMailReply)
 
         Me.MailInId = mailIn.IDВходящего
         Me.MailInInfo = mailIn.ДанныеОВходящем

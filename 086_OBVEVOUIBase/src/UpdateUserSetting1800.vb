@@ -20,7 +20,7 @@ Public Class UpdateUserSetting1800
 				' is_return column below is always visible.
 				Result.Add(New Common.CS.UI.Grids.ColumnInfo(3, "quantity", "Единиц", 70, True, visibale))
 			Case "MailOut grid"
-				Result.Add(New Common.CS.UI.Grids.ColumnInfo(7, "is_return", "Возврат", 70, True, True, UI.Grids.GridColumnTypes.CheckBoxColumn))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo(7, "is_return", "Возврат", 70, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 		End Select
 		Return MakeHashtable(Result)
 	End Function
@@ -35,19 +35,19 @@ Public Class UpdateUserSetting1800
 			' the file are ignored.
 			Case "MassaAllByGroup grid"
 				Result.Add(New Common.CS.UI.Grids.ColumnInfo("quantity", "Единиц", 100, True, True))
-				Result.Add(New Common.CS.UI.Grids.ColumnInfo("price_balance", "Первонач. стоим.", 100, True, True, UI.Grids.GridColumnTypes.DecimalColumn))
-				Result.Add(New Common.CS.UI.Grids.ColumnInfo("price_permanent", "Остат. стоимость", 100, True, True, UI.Grids.GridColumnTypes.DecimalColumn))
-				Result.Add(New Common.CS.UI.Grids.ColumnInfo("price_estimation", "Оценочн. стоим.", 100, True, True, UI.Grids.GridColumnTypes.DecimalColumn))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo("price_balance", "Первонач. стоим.", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo("price_permanent", "Остат. стоимость", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo("price_estimation", "Оценочн. стоим.", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
 			Case "MassaGroups grid"
-				Result.Add(New Common.CS.UI.Grids.ColumnInfo(4, "balans_sum", "Первонач. стоим.", 100, True, True, UI.Grids.GridColumnTypes.DecimalColumn))
-				Result.Add(New Common.CS.UI.Grids.ColumnInfo(5, "ostat_sum", "Остат. стоимость", 100, True, True, UI.Grids.GridColumnTypes.DecimalColumn))
-				Result.Add(New Common.CS.UI.Grids.ColumnInfo(6, "otsen_sum", "Оценочн. стоим.", 100, True, True, UI.Grids.GridColumnTypes.DecimalColumn))
-				Result.Add(New Common.CS.UI.Grids.ColumnInfo(7, "prodazh_sum", "Цена продажи", 100, True, True, UI.Grids.GridColumnTypes.DecimalColumn))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo(4, "balans_sum", "Первонач. стоим.", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo(5, "ostat_sum", "Остат. стоимость", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo(6, "otsen_sum", "Оценочн. стоим.", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo(7, "prodazh_sum", "Цена продажи", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
 			Case "DebtorsDebt grid"
 				' The only entry given an explicit sort direction. The other entries still
 				' overwrite the stored direction with their own SortDir.
 				Result.Add(New Common.CS.UI.Grids.ColumnInfo("DebtNumber", "Номер", 20, True, True, Xceed.Grid.SortDirection.Ascending, 0))
-				Result.Add(New Common.CS.UI.Grids.ColumnInfo("Summ", "Сумма задолженности", 100, True, True, UI.Grids.GridColumnTypes.DecimalColumn))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo("Summ", "Сумма задолженности", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
 		End Select
 		Return MakeHashtable(Result)
 	End Function

@@ -18,7 +18,7 @@ Public Class UpdateUserSetting2300
 		Select Case GridName
 			Case "MassaAllByGroup grid"
 				' Added hidden in every layout, regardless of the default flag.
-				Result.Add(New UI.Grids.ColumnInfo(1, "inventory_number", "Инв. №", 50, True, False))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo(1, "inventory_number", "Инв. №", 50, True, False))
 		End Select
 		Return MakeHashtable(Result)
 	End Function

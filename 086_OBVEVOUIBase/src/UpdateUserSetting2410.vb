@@ -17,7 +17,7 @@ Public Class UpdateUserSetting2410
 		Dim Result As New ArrayList
 		Select Case GridName
 			Case "RegistryClaim grid"
-				Result.Add(New UI.Grids.ColumnInfo(1, "canvote", "Голосующее", 50, True, True, UI.Grids.GridColumnTypes.CheckBoxColumn))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo(1, "canvote", "Голосующее", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 		End Select
 		Return MakeHashtable(Result)
 	End Function

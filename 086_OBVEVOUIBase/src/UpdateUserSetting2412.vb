@@ -16,7 +16,7 @@ Public Class UpdateUserSetting2412
 		Select Case GridName
 			Case "RegistryCreditor grid"
 				' Always visible, whatever the layout's default flag.
-				Result.Add(New UI.Grids.ColumnInfo(1, "note", "Отметки", 150, True, True))
+				Result.Add(New Common.CS.UI.Grids.ColumnInfo(1, "note", "Отметки", 150, True, True))
 		End Select
 		Return MakeHashtable(Result)
 	End Function

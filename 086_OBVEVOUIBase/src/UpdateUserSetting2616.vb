@@ -24,7 +24,7 @@ Public Class UpdateUserSetting2616
 		Dim aList As New ArrayList
 		Select Case GridName
 			Case "RegistryClaimBuildings grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(1, "canvote", "Голосующее", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(1, "canvote", "Голосующее", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 		End Select
 		Return MakeHashtable(aList)
 	End Function

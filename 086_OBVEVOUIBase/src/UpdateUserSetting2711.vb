@@ -38,7 +38,7 @@ Public Class UpdateUserSetting2711
 			Case "MassaAllByGroup grid"
 				' at_balance already exists in saved layouts, so it is listed as an update with
 				' width 100 and BoolImage type. The 3.23 step later resets its width to 80.
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(12, "at_balance", "На балансе", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(12, "at_balance", "На балансе", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 		End Select
 		Return MakeHashtable(aList)
 	End Function

@@ -33,17 +33,17 @@ Public Class UpdateUserSetting32000
 				' Positions differ per grid: 10 for all operations, 5 for income and outcome, 9
 				' for the summary, and 13 for both property grids. The 3.23 step moves it to 16 in
 				' the two property grids.
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(10, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(10, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 			Case "AccountingIncome grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 			Case "AccountingOutcome grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 			Case "AccountingSummary grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(9, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(9, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 			Case "MassaAllByGroup grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(13, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(13, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 			Case "MassaAllByList grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(13, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(13, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 
 		End Select
 		Return MakeHashtable(aList)

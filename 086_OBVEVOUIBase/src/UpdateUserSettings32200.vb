@@ -36,18 +36,18 @@ Public Class UpdateUserSettings32200
 		Dim aList As New ArrayList
 		Select Case GridName
 			Case "MailIn grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(6, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(6, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 			Case "MailOut grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(9, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(9, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 			Case "MailAgreement grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 			' MailOrder and MailOther share position 4.
 			Case "MailOrder grid", "MailOther grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(4, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(4, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 			Case "AccountingSummary grid"
 				' date_created gets width 1 and a Descending sort. The other columns added here
 				' carry no sort argument.
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(18, "date_created", "Дата создания денежной операции", 1, True, False, Common.CS.UI.Grids.GridColumnTypes.Date, Xceed.Grid.SortDirection.Descending, 1))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(18, "date_created", "Дата создания денежной операции", 1, True, False, Common.CS.UI.Grids.GridColumnTypes.ShortDate, Xceed.Grid.SortDirection.Descending, 1))
 		End Select
 		Return MakeHashtable(aList)
 	End Function
@@ -57,18 +57,18 @@ Public Class UpdateUserSettings32200
 			Case "AccountingSummary grid"
 				' Update_Width_Updated also reads this list. Each width here is written into every
 				' saved layout of the summary grid, default or not.
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo("transaction_date", "Дата", 105, True, True, Common.CS.UI.Grids.GridColumnTypes.Date, Xceed.Grid.SortDirection.Descending, 0))
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo("info_about_queue", "*", 30, True, True, Common.CS.UI.Grids.GridColumnTypes.Text))
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo("manager_amount", "Средства АУ", 125, True, True, Common.CS.UI.Grids.GridColumnTypes.Numeric))
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo("debtor_amount", "Средства должника", 125, True, True, Common.CS.UI.Grids.GridColumnTypes.Numeric))
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo("deposit_amount", "Задатки", 125, True, True, Common.CS.UI.Grids.GridColumnTypes.Numeric))
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo("pledge_amount", "Залоговый", 125, True, True, Common.CS.UI.Grids.GridColumnTypes.Numeric))
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo("payer", "Контрагент", 320, True, True, Common.CS.UI.Grids.GridColumnTypes.Text))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo("transaction_date", "Дата", 105, True, True, Common.CS.UI.Grids.GridColumnTypes.ShortDate, Xceed.Grid.SortDirection.Descending, 0))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo("info_about_queue", "*", 30, True, True, Common.CS.UI.Grids.GridColumnTypes.String))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo("manager_amount", "Средства АУ", 125, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo("debtor_amount", "Средства должника", 125, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo("deposit_amount", "Задатки", 125, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo("pledge_amount", "Залоговый", 125, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo("payer", "Контрагент", 320, True, True, Common.CS.UI.Grids.GridColumnTypes.String))
 				aList.Add(New Common.CS.UI.Grids.ColumnInfo("information_note", "Описание", 580, True, True))
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo("has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo("has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 				' outcome_is_confirmed is listed with width 10, and the width reset applies it
 				' like the others.
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo("outcome_is_confirmed", "Подтверждённая операция", 10, True, False, Common.CS.UI.Grids.GridColumnTypes.BoolImage, Xceed.Grid.SortDirection.None, 2))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo("outcome_is_confirmed", "Подтверждённая операция", 10, True, False, Common.CS.UI.Grids.GridColumnTypes.Boolean, Xceed.Grid.SortDirection.None, 2))
 			Case Else
 		End Select
 		Return MakeHashtable(aList)

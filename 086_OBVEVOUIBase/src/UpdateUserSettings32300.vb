@@ -30,7 +30,7 @@ Public Class UpdateUserSettings32300
 			Case "MassaAllByList grid", "MassaAllByGroup grid"
 				' at_dm_for_bidding takes position 13, the position has_pinned_file got in 3.20.
 				' has_pinned_file itself moves to 16 in GetUpdateColumn.
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(13, "at_dm_for_bidding", "*", 30, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(13, "at_dm_for_bidding", "*", 30, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 		End Select
 		Return MakeHashtable(aList)
 	End Function
@@ -38,10 +38,10 @@ Public Class UpdateUserSettings32300
 		Dim aList As New ArrayList
 		Select Case GridName
 			Case "MassaAllByList grid", "MassaAllByGroup grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(16, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(16, "has_pinned_file", "", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 				' at_balance has no position, so only its width is reset: 80 instead of the 100
 				' set in 2.7.11.
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo("at_balance", "На балансе", 80, True, True, Common.CS.UI.Grids.GridColumnTypes.BoolImage))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo("at_balance", "На балансе", 80, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 
 		End Select
 		Return MakeHashtable(aList)

@@ -20,11 +20,11 @@ Public Class UpdateUserSettings32600
 				' The creditor registers get a paid sum column and the claim register a paid
 				' percent column. Positions and widths differ between them: 5 and 90, 12 and 110,
 				' 3 and 100.
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(5, "_paid_sum", "Погашено, руб.", 90, True, False, Common.CS.UI.Grids.GridColumnTypes.Numeric))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(5, "_paid_sum", "Погашено, руб.", 90, True, False, Common.CS.UI.Grids.GridColumnTypes.Currency))
 			Case "RegistryClaim grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(12, "_paid_percent", "Погашено, %", 110, True, False, Common.CS.UI.Grids.GridColumnTypes.Numeric))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(12, "_paid_percent", "Погашено, %", 110, True, False, Common.CS.UI.Grids.GridColumnTypes.Currency))
 			Case "RegistryCreditorCur grid"
-				aList.Add(New Common.CS.UI.Grids.ColumnInfo(3, "_paid_sum", "Погашено, руб.", 100, True, False, Common.CS.UI.Grids.GridColumnTypes.Numeric))
+				aList.Add(New Common.CS.UI.Grids.ColumnInfo(3, "_paid_sum", "Погашено, руб.", 100, True, False, Common.CS.UI.Grids.GridColumnTypes.Currency))
 		End Select
 		Return MakeHashtable(aList)
 	End Function

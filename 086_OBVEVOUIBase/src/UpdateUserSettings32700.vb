@@ -19,7 +19,7 @@ Inherits BaseUpdateUserSettings
         Select Case GridName
             ' Both Massa grids share one entry list, so a change here reaches both.
             Case "MassaAllByList grid", "MassaAllByGroup grid"
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(14, "comment", "Примечание", 250, True, False, Common.CS.UI.Grids.GridColumnTypes.Text))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(14, "comment", "Примечание", 250, True, False, Common.CS.UI.Grids.GridColumnTypes.String))
         End Select
 
 
@@ -36,7 +36,7 @@ Inherits BaseUpdateUserSettings
 
             Case "MassaAllByList grid", "MassaAllByGroup grid"
 
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(13, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.CheckBox))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(13, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
                 List.Add(New Common.CS.UI.Grids.ColumnInfo(7, "price_estimation", "Рыночная стоимость", 120, True, True, Common.CS.UI.Grids.GridColumnTypes.Currency))
 
 
@@ -47,34 +47,34 @@ Inherits BaseUpdateUserSettings
 
             Case "MailIn grid"
 
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(6, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.CheckBox))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(6, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 
             Case "MailOut grid"
 
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(9, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.CheckBox))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(9, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 
             Case "MailAgreement grid"
 
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.CheckBox))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 
             Case "MailOrder grid", "MailOther grid"
 
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(4, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.CheckBox))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(4, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 
             Case "AccountingAll grid"
 
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(10, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.CheckBox))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(10, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 
             Case "AccountingIncome grid"
 
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.CheckBox))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
             Case "AccountingOutcome grid"
 
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.CheckBox))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(5, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 
             Case "AccountingSummary grid"
 
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(9, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.CheckBox))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(9, "has_pinned_file", "Файл", 50, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 
         End Select
 

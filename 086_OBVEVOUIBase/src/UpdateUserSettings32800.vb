@@ -15,7 +15,7 @@ Inherits BaseUpdateUserSettings
 
         Select Case GridName
             Case "MassaAllByList grid", "MassaAllByGroup grid"
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(7, "owned_by_mortgagee", "Оставлено за залоговым кредитором", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.CheckBox))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(7, "owned_by_mortgagee", "Оставлено за залоговым кредитором", 100, True, True, Common.CS.UI.Grids.GridColumnTypes.Boolean))
 
         End Select
 

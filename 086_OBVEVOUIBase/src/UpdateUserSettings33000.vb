@@ -25,7 +25,7 @@ Inherits BaseUpdateUserSettings
 
         Select Case GridName
             Case "AccountingIncome grid"
-                List.Add(New OBVEVO.Common.CS.UI.Grids.ColumnInfo(1, "account_name", "Учётная группа", 200, True, True, Common.CS.UI.Grids.GridColumnTypes.Text))
+                List.Add(New OBVEVO.Common.CS.UI.Grids.ColumnInfo(1, "account_name", "Учётная группа", 200, True, True, Common.CS.UI.Grids.GridColumnTypes.String))
         End Select
 
 

@@ -19,7 +19,7 @@ Public Class UpdateUserSettings4100
             Case "RegistryClaim grid"
                 ' Unlike the other entries, this one passes two further arguments after the column
                 ' type.
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(20, "_review_sent", "Отзыв/Возражение", 70, True, True, Common.CS.UI.Grids.GridColumnTypes.Text, CType(1, SortDirection), 20))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(20, "_review_sent", "Отзыв/Возражение", 70, True, True, Common.CS.UI.Grids.GridColumnTypes.String, CType(1, SortDirection), 20))
         End Select
 
         Return MakeHashtable(List)

@@ -13,13 +13,13 @@ Inherits BaseUpdateUserSettings
             Case "RegistryClaim grid"
                 ' RegistryClaim and RegistryClaimCur get the same three fields in the same order,
                 ' at first arguments 4–6 and 2–4.
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(4, "_inn", "ИНН", 200, True, False, Common.CS.UI.Grids.GridColumnTypes.Text))
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(5, "_ogrn", "ОГРН(ИП)", 200, True, False, Common.CS.UI.Grids.GridColumnTypes.Text))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(4, "_inn", "ИНН", 200, True, False, Common.CS.UI.Grids.GridColumnTypes.String))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(5, "_ogrn", "ОГРН(ИП)", 200, True, False, Common.CS.UI.Grids.GridColumnTypes.String))
                 ' _bank_details omits the column-type argument that the other two entries pass.
                 List.Add(New Common.CS.UI.Grids.ColumnInfo(6, "_bank_details", "Банковские реквизиты", 200, True, False))
             Case "RegistryClaimCur grid"
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(2, "_inn", "ИНН", 200, True, False, Common.CS.UI.Grids.GridColumnTypes.Text))
-                List.Add(New Common.CS.UI.Grids.ColumnInfo(3, "_ogrn", "ОГРН(ИП)", 200, True, False, Common.CS.UI.Grids.GridColumnTypes.Text))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(2, "_inn", "ИНН", 200, True, False, Common.CS.UI.Grids.GridColumnTypes.String))
+                List.Add(New Common.CS.UI.Grids.ColumnInfo(3, "_ogrn", "ОГРН(ИП)", 200, True, False, Common.CS.UI.Grids.GridColumnTypes.String))
                 List.Add(New Common.CS.UI.Grids.ColumnInfo(4, "_bank_details", "Банковские реквизиты", 200, True, False))
         End Select
 

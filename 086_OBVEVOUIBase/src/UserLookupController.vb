@@ -88,11 +88,11 @@ Public Class UserLookupState : Inherits BaseState
         End Set
     End Property
 
-    Public ReadOnly Property CurrentUser As GARTARO.Data.UserDS.UserRow
+    Public ReadOnly Property CurrentUser As OBVEVO.Data.UserDS.UserRow
         Get
             ' Relies on the grid row Index matching the row's position in the bound
             ' UserDataTable. Throws when CurrentRow is Nothing, so check IsSelected first.
-            Return CType(CType(Me.CurrentRow.GridControl.DataSource, GARTARO.Data.UserDS.UserDataTable)(Me.CurrentRow.Index), GARTARO.Data.UserDS.UserRow)
+            Return CType(CType(Me.CurrentRow.GridControl.DataSource, OBVEVO.Data.UserDS.UserDataTable)(Me.CurrentRow.Index), OBVEVO.Data.UserDS.UserRow)
         End Get
     End Property
 

@@ -114,7 +114,7 @@ namespace Xceed.SmartUI.Controls.ToolBar
     }
 
     /// <summary>A text box in the toolbar; the text typed is the tool's Text.</summary>
-    public class TextBoxTool : Tool
+    public partial class TextBoxTool : Tool
     {
         private readonly TextBox textBox = new TextBox();
 

@@ -15,7 +15,7 @@ namespace Xceed.SmartUI
     /// A control that shows smart items in a row (toolbars, status bars) or a column (task
     /// panes, lists). A click on an item with sub-items drops them down as a menu.
     /// </summary>
-    public class SmartControl : Control, ISupportInitialize
+    public partial class SmartControl : Control, ISupportInitialize
     {
         public void BeginInit() => SuspendLayout();
 

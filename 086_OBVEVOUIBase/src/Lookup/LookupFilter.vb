@@ -90,17 +90,17 @@ Public MustInherit Class LookupFilter
     ''' </summary>
     Public Shared ColumnsAnalytics As ColumnInfo() = New ColumnInfo() {
                         New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.analytics_image, String.Empty, 7, True, True),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.address, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.addressf, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.date_reg, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.fio, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.id, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.inn, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.ogrn, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.okpo, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.region, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.stitle, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn, Xceed.Grid.SortDirection.Ascending),
-                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.title, String.Empty, 100, True, False, GridColumnTypes.TextBoxColumn)}
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.address, String.Empty, 100, True, False, GridColumnTypes.String),
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.addressf, String.Empty, 100, True, False, GridColumnTypes.String),
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.date_reg, String.Empty, 100, True, False, GridColumnTypes.String),
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.fio, String.Empty, 100, True, False, GridColumnTypes.String),
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.id, String.Empty, 100, True, False, GridColumnTypes.String),
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.inn, String.Empty, 100, True, False, GridColumnTypes.String),
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.ogrn, String.Empty, 100, True, False, GridColumnTypes.String),
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.okpo, String.Empty, 100, True, False, GridColumnTypes.String),
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.region, String.Empty, 100, True, False, GridColumnTypes.String),
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.stitle, String.Empty, 100, True, False, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0),
+                        New ColumnInfo(LookupAnalyticsAPI.LookupAnalyticsColumnInfo.title, String.Empty, 100, True, False, GridColumnTypes.String)}
     ''' <summary>
     ''' Context ids; each is Guid.Empty until set.
     ''' </summary>

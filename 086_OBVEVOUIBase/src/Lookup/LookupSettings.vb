@@ -1,8 +1,4 @@
 Namespace Lookup
-Public Enum TypeLookup
-    Lookup
-    ListLookup
-End Enum
 Public Class LookupSettings
     Public ReadOnly Title As String
     Public ReadOnly Filters As LookupFilter()

@@ -193,7 +193,7 @@ Namespace Lookup.FilterableLookup
       End Get
     End Property
 
-    Public Event CreateItemClicked As Action
+    Public Event CreateItemClicked As System.Action
 
 #Region "Create Item"
 

@@ -94,7 +94,7 @@ Public Class UCListLookup
         End If
         For Each row As DataRow In _FilterOfLookup.LoadData.Rows
             If _columnsFormatTitle.Count = 0 Then
-                cbItemsList.Items.Add(New ListItemLookup(row, New String() {_FilterOfLookup.Columns.Item(0).FieldName}, _formatTitle))
+                cbItemsList.Items.Add(New ListItemLookup(row, New String() {_FilterOfLookup.Columns(0).FieldName}, _formatTitle))
             Else
                 cbItemsList.Items.Add(New ListItemLookup(row, _columnsFormatTitle, _formatTitle))
             End If
@@ -134,11 +134,11 @@ Public Class UCListLookup
             If _columnsFormatTitle.Count = 0 Then
                 If accountType <> -1 Then
                     If Not (row("is_close")) AndAlso (row("account_type").ToString.Equals(accountType.ToString) OrElse row("account_type") Is DBNull.Value) Then
-                        cbItemsList.Items.Add(New ListItemLookup(row, New String() {_FilterOfLookup.Columns.Item(0).FieldName}, _formatTitle))
+                        cbItemsList.Items.Add(New ListItemLookup(row, New String() {_FilterOfLookup.Columns(0).FieldName}, _formatTitle))
                     End If
                 Else
                     If Not row("is_close") Then
-                        cbItemsList.Items.Add(New ListItemLookup(row, New String() {_FilterOfLookup.Columns.Item(0).FieldName}, _formatTitle))
+                        cbItemsList.Items.Add(New ListItemLookup(row, New String() {_FilterOfLookup.Columns(0).FieldName}, _formatTitle))
                     End If
                 End If
             Else

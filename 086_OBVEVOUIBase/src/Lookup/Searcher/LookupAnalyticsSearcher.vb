@@ -15,7 +15,7 @@ Namespace Lookup.Searcher
         Private _analyticsTable As DataTable
         Private _lookupFilter As LookupFilter
 
-        Public Property EnableSearch As Boolean Implements ISearcher.EnableSearch
+        Public Property EnableSearch As Boolean
             Get
                 Return _enableSearch
             End Get

@@ -130,7 +130,7 @@ Namespace Lookup.Searcher
         Private Sub InitLoadTableColumn(dt As DataTable, colf As ColumnInfo)
             ' Checkbox columns are typed Boolean so InitRows can store True. Existing names are
             ' skipped, so overlap with ColumnsAnalytics is allowed.
-            If colf.ColumnType = GridColumnTypes.StringCheckBox Then
+            If colf.ColumnType = GridColumnTypes.Boolean Then
                 'Если колонка типа CheckBox
                 If dt.Columns.IndexOf(colf.FieldName) < 0 Then
                     'Если колонка с указным именем не присутствует в DataTable
@@ -162,7 +162,7 @@ Namespace Lookup.Searcher
                     Next
 
                     For Each col As ColumnInfo In LookupFilter.ColumnsAnalytics
-                        If col.ColumnType = GridColumnTypes.StringCheckBox Then
+                        If col.ColumnType = GridColumnTypes.Boolean Then
                             ' Database rows have no analytics values, so checkbox columns get True
                             ' and the rest get an empty string.
                             row(col.FieldName) = True

@@ -57,8 +57,8 @@ Namespace Lookup.StandartLookup
         ''' <summary>
         ''' Поисковый диспетчер.
         ''' </summary>
-        Private dispatcherSearch As AMA.SharpUtils.AsyncSearch.IRevisionedRequestDispatcher
-        Private asynDispatcherSearch As AMA.SharpUtils.AsyncSearch.AsynchronousDispatcher
+        Private dispatcherSearch As OBVEVO.SharpUtils.AsyncSearch.IRevisionedRequestDispatcher
+        Private asynDispatcherSearch As OBVEVO.SharpUtils.AsyncSearch.AsynchronousDispatcher
 #End Region
 
 #Region "SEARCH"
@@ -67,10 +67,10 @@ Namespace Lookup.StandartLookup
         ''' </summary>
         Private Sub InitializeSearchThread()
             lookupDbSearcher = New Searcher.LookupDataBaseSearcher
-            Dim lookupDbSt As New AMA.SharpUtils.AsyncSearch.SearchThread(lookupDbSearcher)
+            Dim lookupDbSt As New OBVEVO.SharpUtils.AsyncSearch.SearchThread(lookupDbSearcher)
             analyticsSearcher = New Searcher.LookupAnalyticsSearcher
-            Dim lookuAnalyticsSt As New AMA.SharpUtils.AsyncSearch.SearchThread(analyticsSearcher)
-            asynDispatcherSearch = New AMA.SharpUtils.AsyncSearch.AsynchronousDispatcher(New AMA.SharpUtils.AsyncSearch.SearchThread() _
+            Dim lookuAnalyticsSt As New OBVEVO.SharpUtils.AsyncSearch.SearchThread(analyticsSearcher)
+            asynDispatcherSearch = New OBVEVO.SharpUtils.AsyncSearch.AsynchronousDispatcher(New OBVEVO.SharpUtils.AsyncSearch.SearchThread() _
                                                                                          {lookupDbSt, lookuAnalyticsSt})
             ' The dispatcher is taken from a SearchSpec wrapping both threads, so a single
             ' Conditions assignment drives the database and register searches together.
@@ -118,7 +118,7 @@ Namespace Lookup.StandartLookup
                             MyBase.DoCommand(command)
                     End Select
                 Catch ex As Exception
-                    GARTARO.Common.Alert.ShowErrorBox(ex, Nothing)
+                    OBVEVO.Common.Alert.ShowErrorBox(ex, Nothing)
                 Finally
                     Me.Lookup.Cursor = Cursors.Default
                 End Try
@@ -146,7 +146,7 @@ Namespace Lookup.StandartLookup
         End Sub
 
         Private Sub DoResizeHandler()
-            Me.Lookup.gd.DoResize()
+            Me.Lookup.ContentViewGrid.DoResize()
         End Sub
 
         Private Sub RefreshSearch()
@@ -265,8 +265,8 @@ Namespace Lookup.StandartLookup
         Private Sub DoStartSearch()
             ' Loading visuals are skipped under testing, where no visible form is expected.
             If Not MyState.Settings.IsUnderTesting Then
-                Me.Lookup.gd.StartLoading()
-                Me.Lookup.gd.Cursor = Cursors.WaitCursor
+                Me.Lookup.ContentViewGrid.StartLoading()
+                Me.Lookup.ContentViewGrid.Cursor = Cursors.WaitCursor
             End If
 
             ' Source is set to Nothing so that register portions of the new request are dropped
@@ -281,23 +281,23 @@ Namespace Lookup.StandartLookup
         Private Sub DoEndSearch()
             ' The grid is hidden while its settings and data are reloaded and shown again at the
             ' end.
-            Me.Lookup.gd.Visible = False
+            Me.Lookup.ContentViewGrid.Visible = False
 
-            MyState.GridInf = New GARTARO.Common.CS.USettings.GridSettings(NAME_LIST_VIEWS, String.Empty, String.Empty, True)
+            MyState.GridInf = New OBVEVO.Common.CS.USettings.GridSettings(NAME_LIST_VIEWS, String.Empty, String.Empty, True)
 
             ' Register columns come first, then the current filter's columns.
-            Dim lstColumns As List(Of GARTARO.Common.CS.UI.Grids.ColumnInfo) = LookupFilter.ColumnsAnalytics.ToList()
+            Dim lstColumns As List(Of OBVEVO.Common.CS.UI.Grids.ColumnInfo) = LookupFilter.ColumnsAnalytics.ToList()
 
             If Not IsNothing(MyState.FilterCurrent) Then
                 lstColumns.AddRange(MyState.FilterCurrent.Columns.ToList())
             End If
 
-            GARTARO.Common.CS.UI.Helpers.GridHelper.FillGridSettings(MyState.GridInf, lstColumns)
-            Me.Lookup.gd.DataLoad(MyState.GridInf, Me, MyState.Source, False)
+            OBVEVO.Common.CS.UI.Helpers.GridHelper.FillGridSettings(MyState.GridInf, lstColumns)
+            Me.Lookup.ContentViewGrid.DataLoad(MyState.GridInf, Me, MyState.Source, False)
 
             If Not MyState.Settings.IsUnderTesting Then
-                Me.Lookup.gd.Cursor = Cursors.Arrow
-                Me.Lookup.gd.EndLoading()
+                Me.Lookup.ContentViewGrid.Cursor = Cursors.Arrow
+                Me.Lookup.ContentViewGrid.EndLoading()
                 Me.DoCommand("ResizeCtrl")
             End If
 
@@ -305,7 +305,7 @@ Namespace Lookup.StandartLookup
                 Me.SelectAddedItem()
             End If
 
-            Me.Lookup.gd.Visible = True
+            Me.Lookup.ContentViewGrid.Visible = True
         End Sub
 
         Private Sub CancelSearch()
@@ -335,7 +335,7 @@ Namespace Lookup.StandartLookup
         End Sub
 
         Public Sub SelectFirst()
-            Me.Lookup.gd.SelectFirst()
+            Me.Lookup.ContentViewGrid.SelectFirst()
             ' Marks the result as OK without closing the form.
             Me.Lookup.DialogResult = System.Windows.Forms.DialogResult.OK
         End Sub
@@ -375,7 +375,7 @@ Namespace Lookup.StandartLookup
             ' grid now has "AB","CD","EF", then "EF" is selected.
             Dim addedColname As String = currentColumns.Except(columnNames).FirstOrDefault()
 
-            Dim addedRow As Xceed.Grid.DataRow = Me.Lookup.gd.Grid.DataRows.Cast(Of Xceed.Grid.DataRow)().FirstOrDefault( _
+            Dim addedRow As Xceed.Grid.DataRow = Me.Lookup.ContentViewGrid.Grid.DataRows.Cast(Of Xceed.Grid.DataRow)().FirstOrDefault( _
                 Function(row As Xceed.Grid.DataRow) As Boolean
                     Dim sb As New StringBuilder()
                     For i As Integer = 0 To MyState.FilterCurrent.Columns.Count - 1
@@ -387,7 +387,7 @@ Namespace Lookup.StandartLookup
 
             If addedRow IsNot Nothing Then
                 SetCurrentRow(addedRow)
-                Me.Lookup.gd.Focus()
+                Me.Lookup.ContentViewGrid.Focus()
             End If
 
             ' The snapshot is cleared so that only the first reload after a creation moves the
@@ -399,7 +399,7 @@ Namespace Lookup.StandartLookup
 
 #Region "Search events handlers"
 
-        Private Sub OnEndSearchViewHandler(ByVal res As AMA.SharpUtils.AsyncSearch.IRevisionedRequestDispatcher)
+        Private Sub OnEndSearchViewHandler(ByVal res As OBVEVO.SharpUtils.AsyncSearch.IRevisionedRequestDispatcher)
             ' The old dispatcher's callback is detached first so that only one dispatcher delivers
             ' portions to AddFounds.
             If Not dispatcherSearch Is Nothing Then
@@ -430,9 +430,9 @@ Namespace Lookup.StandartLookup
                                                        ' revision matches the dispatcher's current one. The
                                                        ' database result is always applied, because it
                                                        ' rebuilds Source for whatever request is current.
-                                                       If (revision = CType(dispatcherSearch, AMA.SharpUtils.AsyncSearch.IRevisionedRequest).Revision) OrElse isDb Then
+                                                       If (revision = CType(dispatcherSearch, OBVEVO.SharpUtils.AsyncSearch.IRevisionedRequest).Revision) OrElse isDb Then
 
-                                                           Me.Lookup.gd.Grid.SuspendLayout()
+                                                           Me.Lookup.ContentViewGrid.Grid.SuspendLayout()
                                                            If isDb Then
                                                                Dim dataRes As KeyValuePair(Of DataTable, ArrayList) = CType(found, KeyValuePair(Of DataTable, ArrayList))
 
@@ -477,7 +477,7 @@ Namespace Lookup.StandartLookup
                                                                    End If
                                                                End If
                                                            End If
-                                                           Me.Lookup.gd.Grid.ResumeLayout()
+                                                           Me.Lookup.ContentViewGrid.Grid.ResumeLayout()
                                                            Me.Lookup.ViewPreview()
                                                        End If
                                                    End Sub))
@@ -506,15 +506,15 @@ Namespace Lookup.StandartLookup
         Private _isFoundInDb As Boolean
 
         Private Sub OnEndSearch_DB(ByVal sender As Object, ByVal e As EventArgs)
-            Dim searchObject As AMA.SharpUtils.AsyncSearch.SearchThread = DirectCast(sender, AMA.SharpUtils.AsyncSearch.SearchThread)
+            Dim searchObject As OBVEVO.SharpUtils.AsyncSearch.SearchThread = DirectCast(sender, OBVEVO.SharpUtils.AsyncSearch.SearchThread)
             ' The empty-result message is updated only for the current request. The success flag
             ' is set even for a stale one.
-            If searchObject.Revision = CType(Me.dispatcherSearch, AMA.SharpUtils.AsyncSearch.IRevisionedRequest).Revision Then
+            If searchObject.Revision = CType(Me.dispatcherSearch, OBVEVO.SharpUtils.AsyncSearch.IRevisionedRequest).Revision Then
                 If Not MyState.Settings.IsUnderTesting Then
                     DoSetGridDataSource()
                 End If
             End If
-            If searchObject.State = AMA.SharpUtils.AsyncSearch.State.Success Then
+            If searchObject.State = OBVEVO.SharpUtils.AsyncSearch.State.OnPortion Then
                 IsFoundInDb = True
             End If
         End Sub
@@ -534,15 +534,15 @@ Namespace Lookup.StandartLookup
         Private _isFoundInAnalytics As Boolean
 
         Private Sub OnEndSearch_Online(ByVal sender As Object, ByVal e As EventArgs)
-            Dim searchObject As AMA.SharpUtils.AsyncSearch.SearchThread = DirectCast(sender, AMA.SharpUtils.AsyncSearch.SearchThread)
+            Dim searchObject As OBVEVO.SharpUtils.AsyncSearch.SearchThread = DirectCast(sender, OBVEVO.SharpUtils.AsyncSearch.SearchThread)
             ' The same rule as for the database thread: only the current revision touches the
             ' form.
-            If searchObject.Revision = CType(Me.dispatcherSearch, AMA.SharpUtils.AsyncSearch.IRevisionedRequest).Revision Then
+            If searchObject.Revision = CType(Me.dispatcherSearch, OBVEVO.SharpUtils.AsyncSearch.IRevisionedRequest).Revision Then
                 If Not MyState.Settings.IsUnderTesting Then
                     DoSetGridDataSource()
                 End If
             End If
-            If searchObject.State = AMA.SharpUtils.AsyncSearch.State.Success Then
+            If searchObject.State = OBVEVO.SharpUtils.AsyncSearch.State.OnPortion Then
                 IsFoundInAnalytics = True
             End If
         End Sub
@@ -553,7 +553,7 @@ Namespace Lookup.StandartLookup
                 ' counterparty is being looked up. An empty grid with no text is the normal start
                 ' state.
                 If Not String.IsNullOrEmpty(Me.Lookup.Search.VirtualTextBox.Text) OrElse MyState.TypeOfLookup = TypeLookup.NewCounterparty Then
-                    If Me.Lookup.gd.Grid.DataRows.Count = 0 Then
+                    If Me.Lookup.ContentViewGrid.Grid.DataRows.Count = 0 Then
                         Me.Lookup.ShowNullResultSearch()
                     Else
                         Me.Lookup.NotShowNullResultSearch()
@@ -567,7 +567,7 @@ Namespace Lookup.StandartLookup
         End Sub
 
         Private Sub SetCurrentRow(ByVal row As Xceed.Grid.DataRow)
-            Me.Lookup.gd.SetCurrentRow(row)
+            Me.Lookup.ContentViewGrid.SetCurrentRow(row)
         End Sub
 
 
@@ -588,7 +588,7 @@ Namespace Lookup.StandartLookup
 #Region "Helper functions for creating new object"
 
         Private Function GetCurrentColumnNames() As List(Of String)
-            Return (From row As Xceed.Grid.DataRow In Me.Lookup.gd.Grid.DataRows Select GetRowAsString(row)).ToList()
+            Return (From row As Xceed.Grid.DataRow In Me.Lookup.ContentViewGrid.Grid.DataRows Select GetRowAsString(row)).ToList()
         End Function
 
         ''' <summary>

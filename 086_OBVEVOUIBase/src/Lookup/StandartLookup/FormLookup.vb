@@ -527,8 +527,7 @@ Namespace Lookup.StandartLookup
             Controller.DoCommand("Create")
         End Sub
 
-        Private Sub searchControl_SelectItemEvent(ByVal sender As Object,
-                                ByVal e As EventArgs)
+        Private Sub searchControl_SelectItemEvent()
             Controller.DoCommand("Delete")
         End Sub
 

@@ -87,13 +87,13 @@ Namespace Lookup.StandartLookup
                     Me.FilterCurrent = settings.Filters.FirstOrDefault()
                 End If
             Else
-                Me.FilterCurrent = Settings.FilterDefault()
+                Me.FilterCurrent = Settings.FilterDefault
                 Filters = settings.Filters
             End If
 
             ' The view must be a FormLookup, because Lookup casts it. Multi-select settings allow
             ' extended multiple selection; otherwise only one row can be selected.
-            Lookup.XceedControl.Grid.SelectionMode = CType(IIf(settings.IsMultiSelect, SelectionMode.MultiExtended, SelectionMode.One), SelectionMode)
+            Lookup.ContentViewGrid.Grid.SelectionMode = CType(IIf(settings.IsMultiSelect, SelectionMode.MultiExtended, SelectionMode.One), SelectionMode)
         End Sub
 
 #Region "Properties from View"
@@ -109,7 +109,7 @@ Namespace Lookup.StandartLookup
         End Property
         Public ReadOnly Property CurrentRow() As Xceed.Grid.DataRow
             Get
-                Return CType(Lookup.XceedControl.Grid.CurrentRow, Xceed.Grid.DataRow)
+                Return CType(Lookup.ContentViewGrid.Grid.CurrentRow, Xceed.Grid.DataRow)
             End Get
         End Property
         Public ReadOnly Property Table() As DataTable
@@ -154,8 +154,8 @@ Namespace Lookup.StandartLookup
                     result.Add(SelectItemAnalytics)
                     Return result
                 End If
-                If Not IsNothing(Lookup.XceedControl.Grid.SelectedRows) Then
-                    For Each row As Xceed.Grid.DataRow In Lookup.XceedControl.Grid.SelectedRows
+                If Not IsNothing(Lookup.ContentViewGrid.Grid.SelectedRows) Then
+                    For Each row As Xceed.Grid.DataRow In Lookup.ContentViewGrid.Grid.SelectedRows
                         result.Add(GetRow(row.Index))
                     Next
                     Return result
