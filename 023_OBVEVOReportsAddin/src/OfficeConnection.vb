@@ -47,6 +47,9 @@ Public Class OfficeConnection
     Private m_Application As Object = Nothing
     Private m_WordPlugin As PluginWord = Nothing
 
+    ''' <summary>An error of the registry or Word work, which is also logged.</summary>
+    Public Event ErrorOccured(ByVal message As String, ByVal ex As Exception)
+
     Public Sub OnAddInsUpdate(ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnAddInsUpdate
     End Sub
 
@@ -78,7 +81,7 @@ Public Class OfficeConnection
         Me.m_WordPlugin.SetEvents()
     End Sub
 
-    Public Shared Function IsInstalled() As Boolean
+    Public Function IsInstalled() As Boolean
         ' The key is per-user under HKCU and is opened for writing. Registry key names are
         ' case-insensitive, so this matches the key written by RestorePluginSettings.
         Dim hKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\Word\Addins\AMAOfficeAddIn.OfficeConnection", True)
@@ -89,13 +92,14 @@ Public Class OfficeConnection
     ''' With IsDeleteKey True the key is removed first, so it is recreated below with
     ''' LoadBehavior 16. DeleteSubKey with False does not throw when the key is missing.
     ''' </summary>
-    Public Shared Sub RestorePluginSettings(ByVal IsDeleteKey As Boolean)
+    Public Sub RestorePluginSettings(ByVal IsDeleteKey As Boolean)
         Try
             If IsDeleteKey Then
                 Registry.CurrentUser.DeleteSubKey("Software\Microsoft\Office\Word\Addins\AMAOfficeAddIn.OfficeConnection", False)
             End If
         Catch ex As Exception
             Log.Error("Ошибка при попытке переактивировать надстройку MS Word", ex)
+            RaiseEvent ErrorOccured("Ошибка при попытке переактивировать надстройку MS Word", ex)
         End Try
 
         Dim hKey1 As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\Word\Addins\AMAOfficeAddIn.OfficeConnection", True)
@@ -122,12 +126,13 @@ Public Class OfficeConnection
                 app = Nothing
             Catch ex As Exception
                 Log.Error("Ошибка при попытке активировать надстройку MS Word", ex)
+                RaiseEvent ErrorOccured("Ошибка при попытке активировать надстройку MS Word", ex)
             End Try
         End If
         hKey1.Close()
     End Sub
 
-    Public Shared Sub Unregister()
+    Public Sub Unregister()
         Configure()
         Dim wordApp As Word.ApplicationClass = Nothing
         Try
@@ -136,6 +141,7 @@ Public Class OfficeConnection
             pluginTxBupWord.DeleteBar()
         Catch ex As Exception
             Log.Error("Error in delete AMA bar", ex)
+            RaiseEvent ErrorOccured("Error in delete AMA bar", ex)
         Finally
             If wordApp IsNot Nothing Then
                 Try
@@ -146,6 +152,7 @@ Public Class OfficeConnection
                     wordApp = Nothing
                 Catch ex As Exception
                     Log.Error("Error in save changes", ex)
+                    RaiseEvent ErrorOccured("Error in save changes", ex)
                 End Try
             End If
         End Try
@@ -208,13 +215,13 @@ Public Class WordController : Inherits BaseWordController
     End Class
 
     Public Class Actions
-        Public Shared AMALogo As Action = New Action("", Commands.AMALogo, False, True, ActionTypes.Button, IconList.AMALogo)
-        Public Shared FieldUtils As Action = New Action("Сервис", Commands.FieldUtils, False, True, ActionTypes.Group)
+        Public Shared AMALogo As Action = New Action("", Commands.AMALogo, False, True, ActionTypes.Icon, IconList.AMALogo)
+        Public Shared FieldUtils As Action = New Action("Сервис", Commands.FieldUtils, False, True, ActionTypes.Menu)
 
-        Public Shared FieldShading As Action = New Action("Затенение параметров", Commands.FieldShading, False, False, ActionTypes.Group)
-        Public Shared Always As Action = New Action("Всегда", Commands.Always, False, False, ActionTypes.CheckButton)
-        Public Shared Never As Action = New Action("Никогда", Commands.Never, False, False, ActionTypes.CheckButton)
-        Public Shared WhenSelected As Action = New Action("При выделении", Commands.WhenSelected, False, False, ActionTypes.CheckButton)
+        Public Shared FieldShading As Action = New Action("Затенение параметров", Commands.FieldShading, False, False, ActionTypes.Menu)
+        Public Shared Always As Action = New Action("Всегда", Commands.Always, False, False, ActionTypes.Checked)
+        Public Shared Never As Action = New Action("Никогда", Commands.Never, False, False, ActionTypes.Checked)
+        Public Shared WhenSelected As Action = New Action("При выделении", Commands.WhenSelected, False, False, ActionTypes.Checked)
         Public Shared Validate As Action = New Action("Проверить параметры", Commands.Validate)
         Public Shared ClearStyleField As Action = New Action("Убрать подсветку параметров", Commands.ClearStyleField)
         Public Shared AddBookMark As Action = New Action("Вставить параметр 'ТЕЛО_ДОКУМЕНТА'", Commands.AddBookMark)
@@ -256,7 +263,7 @@ Public Class WordController : Inherits BaseWordController
         ToolBarActions.Add(Action.Activator(GetType(EAssembly), Commands.AppPrefix, VFields))
 
 
-        Dim contacts As Action = New Action("Контрагенты", Commands.Contacts, False, False, ActionTypes.Group)
+        Dim contacts As Action = New Action("Контрагенты", Commands.Contacts, False, False, ActionTypes.Menu)
         contacts.SubActions.Add(Action.Activator(GetType(ETax), Commands.AppPrefix, VFields))
         contacts.SubActions.Add(Action.Activator(GetType(ECourt), Commands.AppPrefix, VFields))
         contacts.SubActions.Add(Action.Activator(GetType(EBank), Commands.AppPrefix, VFields))

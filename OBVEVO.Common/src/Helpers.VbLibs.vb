@@ -1,6 +1,5 @@
-' Members of OBVEVO.Common that its callers in 086, 003, 023, 132 and 140 use and no part holds
+' Members of OBVEVO.Common that its callers in 086, 003, 132 and 140 use and no part holds
 ' (ImageHelper, WeakReferences, WinAPI), written from those callers.
-Imports System.Reflection
 Imports System.Runtime.InteropServices
 
 ''' <summary>
@@ -12,22 +11,14 @@ Public NotInheritable Class ImageHelper
     End Sub
 
     ''' <summary>
-    ''' The image embedded in the type's assembly under the type's namespace (or any resource name ending
-    ''' with the image's name); Nothing when the assembly has no such image.
+    ''' The image embedded in the type's assembly under the type's namespace; Nothing when the assembly has no such image.
     ''' </summary>
     Public Shared Function LoadImageFromResource(resourceType As Type, imageName As String) As Image
-        If resourceType Is Nothing OrElse String.IsNullOrEmpty(imageName) Then Return Nothing
-        Dim asm As Assembly = resourceType.Assembly
-        Dim names As String() = asm.GetManifestResourceNames()
-        Dim name As String = names.FirstOrDefault(Function(n) n = resourceType.Namespace & "." & imageName)
-        If name Is Nothing Then name = names.FirstOrDefault(Function(n) n.EndsWith("." & imageName, StringComparison.OrdinalIgnoreCase))
-        If name Is Nothing Then Return Nothing
-        Using stream As Stream = asm.GetManifestResourceStream(name)
-            Dim copy As New MemoryStream()
-            stream.CopyTo(copy)
-            copy.Position = 0
-            Return Image.FromStream(copy)
-        End Using
+        If String.IsNullOrEmpty(imageName) Then Return Nothing
+        Dim stream As Stream = resourceType.Assembly.GetManifestResourceStream(resourceType, imageName)
+        If stream Is Nothing Then Return Nothing
+        ' The stream stays open: the image reads from it as long as it is in use.
+        Return Image.FromStream(stream)
     End Function
 
     ''' <summary>

@@ -38,6 +38,8 @@ namespace Microsoft.Office.Interop.Word
         public bool Visible { get; set; }
         public bool ScreenUpdating { get; set; } = true;
         public WdAlertLevel DisplayAlerts { get; set; }
+        public Window ActiveWindow => _documents.Active?.ActiveWindow ?? throw new COMException("No document is open.");
+        public Template NormalTemplate { get; } = new TemplateImpl();
         public Options Options { get; } = new OptionsImpl();
         public WdWindowState WindowState { get; set; }
         public string Version => "16.0";
@@ -274,6 +276,14 @@ namespace Microsoft.Office.Interop.Word
     public class ViewImpl : View
     {
         public WdViewType Type { get; set; }
+        public WdFieldShading FieldShading { get; set; } = WdFieldShading.wdFieldShadingWhenSelected;
+        public bool ShowBookmarks { get; set; }
+    }
+
+    /// <summary>The global template (Normal.dot); Word asks to save it on quitting unless it is marked saved.</summary>
+    public class TemplateImpl : Template
+    {
+        public bool Saved { get; set; } = true;
     }
 
     public class RangeImpl : Range

@@ -11,6 +11,7 @@ namespace Microsoft.Office.Interop.Word
     public enum WdColor { wdColorRed = 255, wdColorGreen = 32768, wdColorYellow = 65535 }
     public enum WdDocumentViewDirection { wdDocumentViewLtr = 1 }
     public enum WdFieldType { wdFieldMergeField = 59 }
+    public enum WdFieldShading { wdFieldShadingNever = 0, wdFieldShadingAlways = 1, wdFieldShadingWhenSelected = 2 }
     public enum WdFindWrap { wdFindStop = 0, wdFindContinue = 1 }
     public enum WdGoToDirection { wdGoToLast = -1 }
     public enum WdGoToItem { wdGoToTable = 2, wdGoToLine = 3 }

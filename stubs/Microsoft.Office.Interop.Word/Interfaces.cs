@@ -21,6 +21,8 @@ namespace Microsoft.Office.Interop.Word
         bool Visible { get; set; }
         bool ScreenUpdating { get; set; }
         WdAlertLevel DisplayAlerts { get; set; }
+        Window ActiveWindow { get; }
+        Template NormalTemplate { get; }
         Options Options { get; }
         WdWindowState WindowState { get; set; }
         string Version { get; }
@@ -276,6 +278,13 @@ namespace Microsoft.Office.Interop.Word
     public interface View
     {
         WdViewType Type { get; set; }
+        WdFieldShading FieldShading { get; set; }
+        bool ShowBookmarks { get; set; }
+    }
+    [ComImport, Guid("0d3b3b7a-5f0e-4c27-9a43-3f0b8e2a6c11")]
+    public interface Template
+    {
+        bool Saved { get; set; }
     }
     [ComImport, Guid("21ede463-c39d-438d-bce5-640e13b2941d")]
     public interface Options
