@@ -9,9 +9,9 @@ Imports OBVEVO.Reports.CS
 Public Class AMADocument
     Inherits Document
     Protected _fields As ArrayList
-    Protected _doc As GARTARO.Data.DocumentDS.DocumentRow
+    Protected _doc As OBVEVO.Data.DocumentDS.DocumentRow
 
-    Public Sub New(ByVal doc As GARTARO.Data.DocumentDS.DocumentRow, ByVal context As Object, ByVal EngineName As String)
+    Public Sub New(ByVal doc As OBVEVO.Data.DocumentDS.DocumentRow, ByVal context As Object, ByVal EngineName As String)
         Me._engine = EngineName
         Me._context = context
         Me._elems = New ArrayList
@@ -25,8 +25,8 @@ Public Class AMADocument
             ' A document on a blank takes its blank from another document (blank_id). That
             ' document may sit in a different directory, custom or example.
             If .onblank Then
-                Dim blankDoc As GARTARO.Data.DocumentDS.DocumentRow = _
-                    GARTARO.Data.BO.DocumentBO.GetById(.blank_id).Document(0) 'Only One Blank for Document - so access by index
+                Dim blankDoc As OBVEVO.Data.DocumentDS.DocumentRow = _
+                    OBVEVO.Data.BO.DocumentBO.GetById(.blank_id).Document(0) 'Only One Blank for Document - so access by index
                 Dim blankTemplateDir As String = Me.GetTemplateDirectory(blankDoc)
 
                 Me._blank = IO.Path.Combine(blankTemplateDir, blankDoc.template)
@@ -75,20 +75,20 @@ Public Class AMADocument
             Next
             ' The row is re-read by id so the saved checksum, elems and fields match this
             ' scan. The _doc row itself keeps its old values.
-            Dim docds As GARTARO.Data.DocumentDS = GARTARO.Data.BO.DocumentBO.GetById(Me._doc.document_id)
-            Dim docRow As GARTARO.Data.DocumentDS.DocumentRow = docds.Document(0)
+            Dim docds As OBVEVO.Data.DocumentDS = OBVEVO.Data.BO.DocumentBO.GetById(Me._doc.document_id)
+            Dim docRow As OBVEVO.Data.DocumentDS.DocumentRow = docds.Document(0)
             docRow.checksumm = md5sum
             docRow.elems = Util.Array2String(Me._elemIds)
             docRow.fields = Util.Array2String(Me._fields)
 
-            GARTARO.Data.BO.DocumentBO.Update(docds)
+            OBVEVO.Data.BO.DocumentBO.Update(docds)
         Else
             Me._elemIds = Util.String2ArrayList(Me._doc.elems)
             Me._fields = Util.String2ArrayList(Me._doc.fields)
         End If
     End Sub
 
-    Private Function GetTemplateDirectory(ByVal doc As GARTARO.Data.DocumentDS.DocumentRow) As String
+    Private Function GetTemplateDirectory(ByVal doc As OBVEVO.Data.DocumentDS.DocumentRow) As String
         Dim defaultTemplateDir As String = CS.ReportLib.Config.TheInstance.TplCustomDir
         ' Custom documents come from TplCustomDir, all others from the user template example
         ' folder.
@@ -216,14 +216,14 @@ Public Class AMADocument
     ''' identities must not be empty. An empty filter string makes DataTable.Select return every
     ''' row, and every parameter would then get the marker.
     ''' </summary>
-    Private Shared Sub AddMarkerToNameToParams(ByVal rdsParams As GARTARO.Data.ParamsDS, ByVal identities As IList, ByVal marker As Integer)
+    Private Shared Sub AddMarkerToNameToParams(ByVal rdsParams As OBVEVO.Data.ParamsDS, ByVal identities As IList, ByVal marker As Integer)
         Dim rows() As DataRow = rdsParams.Params.Select(ConvertIdentitiesListToSqlQuery(identities, False))
-        For Each row As GARTARO.Data.ParamsDS.ParamsRow In rows
+        For Each row As OBVEVO.Data.ParamsDS.ParamsRow In rows
             row.dataname &= "." & marker.ToString
         Next
     End Sub
 
-    Friend Shared Sub UpdateOwnerNamesForParams(ByVal rdsParams As GARTARO.Data.ParamsDS)
+    Friend Shared Sub UpdateOwnerNamesForParams(ByVal rdsParams As OBVEVO.Data.ParamsDS)
         AddMarkerToNameToParams(rdsParams, ETax._ParamIdentities, 2)
         AddMarkerToNameToParams(rdsParams, ECourt._ParamIdentities, 3)
         AddMarkerToNameToParams(rdsParams, EBank._ParamIdentities, 4)

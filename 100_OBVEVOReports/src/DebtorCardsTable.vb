@@ -46,7 +46,7 @@ Public Class DebtorCardsTable
     End Function
 
     Private Shared Sub FillTableDebtorBankCards()
-        Dim debtorBankCardDS As GARTARO.Data.DebtorBankCardDS = GARTARO.Data.BO.DebtorBankCardBO.GetByDebtorId(_debtorId)
+        Dim debtorBankCardDS As OBVEVO.Data.DebtorBankCardDS = OBVEVO.Data.BO.DebtorBankCardBO.GetByDebtorId(_debtorId)
         Dim cells As List(Of CS.ReportLib.CellRow)
 
         ' The dash row appears only when the debtor has no cards at all. If every card is virtual,

@@ -241,7 +241,7 @@ Public Class EManager
     ''' <summary>
     ''' Never read; the field carries only the separator Action attribute.
     ''' </summary>
-    <OfficeAddin.Action("Sep1", "Sep1", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep1", "Sep1", OfficeAddin.ActionTypes.Empty)>
     Private Sep1
 
     Protected _regAddress As EManagerRegAddress = Nothing
@@ -282,7 +282,7 @@ Public Class EManager
     <AMAAttribute(621, "Контактные_данные", "")>
     Protected contactDetails As Attribute
 
-    <OfficeAddin.Action("Sep2", "Sep2", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep2", "Sep2", OfficeAddin.ActionTypes.Empty)>
     Private Sep2
 
     Protected _sro As EManagerSRO = Nothing

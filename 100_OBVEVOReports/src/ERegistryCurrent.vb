@@ -117,7 +117,7 @@ Public Class ERegistryCurrentRow
         name_address.Value = _claim_row._name
 
         Dim contact_address As String
-        contact_address = GARTARO.Data.BO.ContactBO.GetContactAddress(_claim_row._contact_id)
+        contact_address = OBVEVO.Data.BO.ContactBO.GetContactAddress(_claim_row._contact_id)
         ' The address is joined to the name only when it is non-empty, so no trailing ", "
         ' appears.
         If Not String.IsNullOrEmpty(contact_address) Then

@@ -17,8 +17,8 @@ Public Class FBGenerator
     End Sub
 
     Protected Overrides Sub PreparePreconstructedParameterEx(ByVal ADocumentID As Guid, _
-                                                             ByVal PreparedParameters As GARTARO.Data.InternalDS.PropsDataTable, _
-                                                             ByVal row As GARTARO.Data.ParamsDS.ParamsRow)
+                                                             ByVal PreparedParameters As OBVEVO.Data.InternalDS.PropsDataTable, _
+                                                             ByVal row As OBVEVO.Data.ParamsDS.ParamsRow)
         ' Matching is case-insensitive. The stored row keeps the original dataname.
         Dim name_up As String = row.dataname.ToUpper
         Dim sret As String = String.Empty

@@ -37,7 +37,7 @@ Protected SepChar As Char() = {("."c)}
     End Sub
 
 
-    Public Sub New(ByVal Context As GenerationContext, ByVal gen As BaseGenerator, ByVal ManProcId As Guid, ByVal ManagerID As Guid, ByVal ProcedureID As Guid, ByVal DeptorID As Guid, ByVal RowNumber As [Integer], ByVal RowValue As String, ByVal grid As Xceed.Grid.GridControl)
+    Public Sub New(ByVal Context As GenerationContext, ByVal gen As BaseGenerator, ByVal ManProcId As Guid, ByVal ManagerID As Guid, ByVal ProcedureID As Guid, ByVal DeptorID As Guid, ByVal RowNumber As Integer, ByVal RowValue As String, ByVal grid As Xceed.Grid.GridControl)
         Me.New()
 
         _ManProcId = ManProcId

@@ -14,9 +14,9 @@ Partial Public Class InventoryTable
     ''' Shared as well, so constructing another InventoryTable replaces the letter for every
     ''' existing instance.
     ''' </summary>
-    Private Shared outLetter As GARTARO.Data.MailOutDS.MailOutRow
+    Private Shared outLetter As OBVEVO.Data.MailOutDS.MailOutRow
 
-    Public Sub New(ByVal mailOutRow As GARTARO.Data.MailOutDS.MailOutRow)
+    Public Sub New(ByVal mailOutRow As OBVEVO.Data.MailOutDS.MailOutRow)
         outLetter = mailOutRow
     End Sub
 
@@ -115,7 +115,7 @@ Partial Public Class InventoryTable
     ''' </summary>
     Public Shared Function GetCurrentFilesPath(manProcID As Guid, mailID As Guid) As String
         Dim currentFilesPath As String
-        Dim path As String = IO.Path.Combine(GARTARO.Data.BO.FileStorageBO.CreateCorespondenceFolder(manProcID), "Исходящие")
+        Dim path As String = IO.Path.Combine(OBVEVO.Data.BO.FileStorageBO.CreateCorespondenceFolder(manProcID), "Исходящие")
         Dim dInfo As New IO.DirectoryInfo(path)
         Dim di As IO.DirectoryInfo = dInfo.GetDirectories(mailID.ToString()).FirstOrDefault(Function(x) x.Name = mailID.ToString())
 

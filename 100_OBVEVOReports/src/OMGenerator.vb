@@ -361,7 +361,7 @@ Public Class OMGenerator
                     End If
                 End If
 
-                Dim agendaArr() As Data.BO.AssemblyBO.AgendaItem = New Global.GARTARO.Data.CS.CreditorMeeting.AssemblyDocService().GetAgendaArray(assembly_id, False)
+                Dim agendaArr() As Data.BO.AssemblyBO.AgendaItem = New Global.OBVEVO.Data.CS.CreditorMeeting.AssemblyDocService().GetAgendaArray(assembly_id, False)
 
                 If Not agendaArr Is Nothing Then
                     Dim i_ As Int64 = 1

@@ -47,7 +47,7 @@ Public Class OutOfRegistryGenerator
 	''' This builds the value for one template parameter and adds exactly one row to
 	''' PreparedParameters.
 	''' </summary>
-	Protected Overrides Sub PreparePreconstructedParameterEx(ByVal ADocumentID As System.Guid, ByVal PreparedParameters As GARTARO.Data.InternalDS.PropsDataTable, ByVal row As GARTARO.Data.ParamsDS.ParamsRow)
+	Protected Overrides Sub PreparePreconstructedParameterEx(ByVal ADocumentID As System.Guid, ByVal PreparedParameters As OBVEVO.Data.InternalDS.PropsDataTable, ByVal row As OBVEVO.Data.ParamsDS.ParamsRow)
 		Dim value As String = String.Empty
 		Select Case row.dataname.ToUpper()
 			Case "REGISTRYNEW.SHOWCLOSEDATEBLOCK"
@@ -75,7 +75,7 @@ Public Class OutOfRegistryGenerator
 				' blank date template.
 				Select Case OBVEVO.Data.DBCommon.GetProcedureType(ProcedureID, Nothing)
 					Case OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings, OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtorNew, OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtor, OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization
-						Dim closeData As DateTime = GARTARO.Data.BO.ManagerProcedureBO.GetRegistryDateClosed(ManagerProcedureCache.ManagerProcedure(0))
+						Dim closeData As DateTime = OBVEVO.Data.BO.ManagerProcedureBO.GetRegistryDateClosed(ManagerProcedureCache.ManagerProcedure(0))
 						If Not DateTime.Equals(closeData, DateTime.MinValue) Then
 							value = document.CreateCDataSection((closeData.ToShortDateString + " г.").Replace("]]>", "]] >")).OuterXml
 						End If
@@ -200,11 +200,11 @@ Public Class OutOfRegistryGenerator
 		Dim paramValue As IList(Of String) = Nothing
 		Dim creditors = RegistryFacade.GetCreditorRegistryListByQueue(New RegistryTotalsArgs(manager_id, procedure_id, deptor_id), queue, part, dateRegistry)
 		If creditors.Count > 0 Then
-			Dim managerProcedures As GARTARO.Data.ManagerProcedureDS.ManagerProcedureRow = Data.BO.ManagerProcedureBO.GetById(manager_id, procedure_id, deptor_id).ManagerProcedure(0)
+			Dim managerProcedures As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow = Data.BO.ManagerProcedureBO.GetById(manager_id, procedure_id, deptor_id).ManagerProcedure(0)
 			' These are loaded once for all creditors rather than per row.
-			Dim creditorClaims As GARTARO.Data.CreditorRegistryDS = Data.BO.CreditorClaimBO.GetAllByManProcId(managerProcedures.manproc_id, False, Nothing)
+			Dim creditorClaims As OBVEVO.Data.CreditorRegistryDS = Data.BO.CreditorClaimBO.GetAllByManProcId(managerProcedures.manproc_id, False, Nothing)
 			Dim defaultReason As String = BO.ManagerBO.GetManagerName(managerProcedures.manager_id, True, Nothing, False, Nothing)
-			For Each creditorRow As GARTARO.Data.CreditorRegistryDS.CreditorRegistryRow In creditors
+			For Each creditorRow As OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow In creditors
 				sb.Append("<row>")
 				If Not creditorRow.Isnumber_lineNull() Then
 					sb.AppendFormat("<pp>{0}</pp>", creditorRow.number_line)
@@ -249,13 +249,13 @@ Public Class OutOfRegistryGenerator
 		Dim sb = New Text.StringBuilder()
 		Dim doc = New Xml.XmlDocument()
 
-		Dim claims As IList(Of GARTARO.Data.CreditorRegistryDS.CreditorClaimRow) = Data.RegistryFacade.GetCreditorClaimListByQueue(New RegistryTotalsArgs(manager_id, procedure_id, deptor_id), queue, part, dateRegistry, Nothing)
-		Dim claimOut As New List(Of GARTARO.Data.CreditorRegistryDS.CreditorClaimRow)()
+		Dim claims As IList(Of OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow) = Data.RegistryFacade.GetCreditorClaimListByQueue(New RegistryTotalsArgs(manager_id, procedure_id, deptor_id), queue, part, dateRegistry, Nothing)
+		Dim claimOut As New List(Of OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow)()
 		' Grouped claims are ordered by group, then by creditor number, so the joined numbers
 		' come out ascending, e.g. "3; 5; 12".
 		claimOut.AddRange(claims.Where(Function(cc) cc.Isclaim_group_idNull() = False).OrderBy(Function(c) c.claim_group_id).ThenBy(Function(c) c._creditor_no))
 
-		Dim claimInClaimGroup As New List(Of GARTARO.Data.CreditorRegistryDS.CreditorClaimRow)()
+		Dim claimInClaimGroup As New List(Of OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow)()
 		claimInClaimGroup.AddRange(claims.Where(Function(cc) cc.Isclaim_group_idNull()))
 
 		If claimOut.Count > 0 Then
@@ -302,7 +302,7 @@ Public Class OutOfRegistryGenerator
 		' then by entry date.
 		Dim sortClaims As List(Of CreditorRegistryDS.CreditorClaimRow) = claimInClaimGroup.OrderBy(Function(cc) cc.number_line).ThenBy(Function(cc) cc.date_in).ToList()
 
-		For Each claim As GARTARO.Data.CreditorRegistryDS.CreditorClaimRow In sortClaims
+		For Each claim As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow In sortClaims
 			sb.Append("<row>")
 			If Not claim.Isnumber_lineNull() Then
 				sb.Append("<pp>" & claim.number_line & "</pp>")
@@ -419,9 +419,9 @@ Public Class OutOfRegistryGenerator
 		Dim hasLinkToNext = param = "REGISTRYNEW.THIRDQUEUECLAIMHISTP3" OrElse param = "REGISTRYNEW.BQUEUECLAIMHISTP3"
 		' Claims are read with DateTime.MaxValue whatever the registry date. Only the history
 		' call is bounded by dateRegistry.
-		Dim claims As IEnumerable(Of GARTARO.Data.CreditorRegistryDS.CreditorClaimRow) = Data.RegistryFacade.GetCreditorClaimListByQueue(calcArgs, queue, part, DateTime.MaxValue, Nothing).ToList()
+		Dim claims As IEnumerable(Of OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow) = Data.RegistryFacade.GetCreditorClaimListByQueue(calcArgs, queue, part, DateTime.MaxValue, Nothing).ToList()
 
-		Dim creditorClaimHistory As List(Of GARTARO.Data.CreditorRegistryDS.CreditorClaimHistoryRow) = _
+		Dim creditorClaimHistory As List(Of OBVEVO.Data.CreditorRegistryDS.CreditorClaimHistoryRow) = _
 		Data.BO.CreditorClaimBO.GetCreditorClaimHistoryByQueue(calcArgs, queue, part, hasLinkToNext, dateRegistry, _
 																													claims, creditorHistoryComments, True, Nothing)
 
@@ -532,7 +532,7 @@ Public Class OutOfRegistryGenerator
 			claimPawns = Data.RegistryFacade.GetCreditorClaimPawnListByQueue(calcArgs, dateRegistry, CByte(43))
 		End If
 
-		For Each claimPawn As GARTARO.Data.CreditorRegistryDS.CreditorClaimPawnRow In claimPawns
+		For Each claimPawn As OBVEVO.Data.CreditorRegistryDS.CreditorClaimPawnRow In claimPawns
 			sb.Append("<row>")
 			If Not claimPawn.Isnumber_lineNull() Then
 				sb.Append("<pp>" & claimPawn.number_line & "</pp>")
@@ -676,7 +676,7 @@ Public Class OutOfRegistryGenerator
 
 		' The list is fetched with the converted part, then kept only where the row's own
 		' queue and part equal the unconverted pair.
-		Dim claims As IList(Of GARTARO.Data.CreditorRegistryDS.CreditorClaimRow) = Data.RegistryFacade.GetCreditorClaimListByQueue(args, queue, partToQueue, dateRegistry, False) _
+		Dim claims As IList(Of OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow) = Data.RegistryFacade.GetCreditorClaimListByQueue(args, queue, partToQueue, dateRegistry, False) _
 			.Where(Function(cc) cc._queue = queue AndAlso cc._part = part).ToList()
 
 
@@ -726,7 +726,7 @@ Public Class OutOfRegistryGenerator
 	''' This joins the creditor numbers of every claim in the row's group in ascending order,
 	''' e.g. "2; 7; 11". Rows without a number are skipped.
 	''' </summary>
-	Private Shared Function Converter(ByVal claimRow As GARTARO.Data.CreditorRegistryDS.CreditorClaimRow) As String
+	Private Shared Function Converter(ByVal claimRow As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow) As String
 		Dim value = String.Empty
 
 		Dim claimClaim As CreditorRegistryDS.CreditorClaimDataTable = Data.BO.CreditorClaimBO.GetByClaimGroupId(claimRow.claim_group_id, Nothing).CreditorClaim

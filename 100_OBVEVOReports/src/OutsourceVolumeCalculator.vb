@@ -3,13 +3,13 @@
 ''' so later changes to the procedure or its team are not seen by this instance.
 ''' </summary>
 Public Class OutsourceVolumeCalculator
-    Protected _proc As GARTARO.Data.ManagerProcedureDS.ManagerProcedureRow
+    Protected _proc As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow
     Protected _starting As Date
     Protected _ending As Date
     Protected _ds As Data.ManagerProcedureTeamDS
     Protected Shared _log As log4net.ILog = log4net.LogManager.GetLogger("OutsourceVolumeCalculator")
 
-    Public Sub New(ByVal proc As GARTARO.Data.ManagerProcedureDS.ManagerProcedureRow)
+    Public Sub New(ByVal proc As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow)
         Me._proc = proc
         Me._starting = proc.procedure_start
         Me._ending = Data.BO.ManagerProcedureBO.GetEndingDate(Me._proc)
@@ -40,7 +40,7 @@ Public Class OutsourceVolumeCalculator
         ' #1/1/1900# means "not given". Any other value replaces the computed procedure ending.
         Dim procFinish As Date = IIf(procEndingPlanned.Equals(#1/1/1900#), Me._ending, procEndingPlanned)
 
-        For Each row As GARTARO.Data.ManagerProcedureTeamDS.ManagerProcedureTeamRow In Me._ds.ManagerProcedureTeam
+        For Each row As OBVEVO.Data.ManagerProcedureTeamDS.ManagerProcedureTeamRow In Me._ds.ManagerProcedureTeam
             If ((Not row.Iscategory_idNull) AndAlso catsHash.ContainsKey(row.category_id)) Then
                 ' toDate is capped at the procedure end, so nothing accrues after it.
                 Dim toDateMin As Date = Data.BO.PlannedManagerFeeCalculator.AMIN1(toDate, procFinish)
@@ -91,7 +91,7 @@ Public Class OutsourceVolumeCalculator
 
         Dim procFinish As Date = IIf(procEndingPlanned.Equals(#1/1/1900#), Me._ending, procEndingPlanned)
 
-        For Each row As GARTARO.Data.ManagerProcedureTeamDS.ManagerProcedureTeamRow In Me._ds.ManagerProcedureTeam
+        For Each row As OBVEVO.Data.ManagerProcedureTeamDS.ManagerProcedureTeamRow In Me._ds.ManagerProcedureTeam
             If ((Not row.Iscategory_idNull) AndAlso catsHash.ContainsKey(row.category_id)) Then
                 Dim toDateMin As Date = Data.BO.PlannedManagerFeeCalculator.AMIN1(toDate, procFinish)
                 If ((Not row.Isstarting_dateNull) AndAlso (row.starting_date <= toDateMin)) Then

@@ -19,18 +19,18 @@ Imports OBVEVO.UI.Base
 ''' </summary>
 <OfficeAddin.Action("Процедура", "Процедура")>
 Public Class EProcedure
-    Inherits GARTAROElement
+    Inherits AMAElement
 
     'Параметры ТПП
 
     <OfficeAddin.Action("Наименование")>
-    <GARTAROAttribute(443, "Наименование", "________________")>
+    <AMAAttribute(443, "Наименование", "________________")>
     Protected Type As Attribute
 
     ''' <summary>
     ''' The field is never read; it only carries the separator action.
     ''' </summary>
-    <OfficeAddin.Action("Sep24", "Sep24", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep24", "Sep24", OfficeAddin.ActionTypes.Empty)>
     Private sep24 As Object
     ''' <summary>
     ''' Not assigned in the shown code; the court child is created in the constructor and
@@ -38,142 +38,142 @@ Public Class EProcedure
     ''' </summary>
     Protected _cort As EProcedureCourt
 
-    <GARTAROAttribute(289, "Дата_следующего_заседания", "«__» _____ 20__ г.")>
+    <AMAAttribute(289, "Дата_следующего_заседания", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Дата и время следующего заседания в АС")>
     Protected next_session_date As Attribute
 
-    <GARTAROAttribute(852, "Дата_адрес_следующего_заседания", "«__» _____ 20__ г.")>
+    <AMAAttribute(852, "Дата_адрес_следующего_заседания", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Дата, время, адрес следующего заседания в АС")>
     Protected next_session_date_address As Attribute
 
-    <GARTAROAttribute(710, "Десять_дней_до_даты_следующего_заседания", "«__» _____ 20__ г.")>
+    <AMAAttribute(710, "Десять_дней_до_даты_следующего_заседания", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("10 дней до даты следующего заседания в АС")>
     Protected ten_days_before_next_session_date As Attribute
 
-    <GARTAROAttribute(690, "Судья", "____________")>
+    <AMAAttribute(690, "Судья", "____________")>
     <OfficeAddin.Action("Судья")>
     Protected judge As Attribute
 
-    <OfficeAddin.Action("Sep", "Sep", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep", "Sep", OfficeAddin.ActionTypes.Empty)>
     Private sep As Object
 
-    <GARTAROAttribute(317, "Должность_АУ", "____________")>
+    <AMAAttribute(317, "Должность_АУ", "____________")>
     <OfficeAddin.Action("Должность управляющего")>
     Protected managerTitle As Attribute
 
-    <GARTAROAttribute(318, "Должность_АУ_с_мал_буквы", "____________")>
+    <AMAAttribute(318, "Должность_АУ_с_мал_буквы", "____________")>
     <OfficeAddin.Action("Должность управляющего (с мал. буквы)")>
     Protected managerTitleLower As Attribute
 
-    <GARTAROAttribute(319, "Должность_АУ.Род", "____________")>
+    <AMAAttribute(319, "Должность_АУ.Род", "____________")>
     <OfficeAddin.Action("Должность управляющего (род. пад.)")>
     Protected managerTitleRP As Attribute
 
-    <GARTAROAttribute(579, "Должность_АУ.Дат", "____________")>
+    <AMAAttribute(579, "Должность_АУ.Дат", "____________")>
     <OfficeAddin.Action("Должность управляющего (дат. пад.)")>
     Protected managerTitleDP As Attribute
 
-    <GARTAROAttribute(327, "Должность_АУ.Твор", "____________")>
+    <AMAAttribute(327, "Должность_АУ.Твор", "____________")>
     <OfficeAddin.Action("Должность управляющего (твор. пад.)")>
     Protected managerTitleTP As Attribute
     Protected _managerType As EProcedureManagerType
 
-    <OfficeAddin.Action("Sep1", "Sep1", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep1", "Sep1", OfficeAddin.ActionTypes.Empty)>
     Private sep1 As Object
 
-    <GARTAROAttribute(1, "Номер_дела", "________________")>
+    <AMAAttribute(1, "Номер_дела", "________________")>
     <OfficeAddin.Action("Номер дела")>
     Protected caseVerdict As Attribute
 
-    <GARTAROAttribute(17, "Дата_решения", "«__» _____ 20__ г.")>
+    <AMAAttribute(17, "Дата_решения", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Дата вынесения решения/определения")>
     Protected caseVerdictDefinitionDate As Attribute
 
-    <GARTAROAttribute(62, "Реквизиты_решения", "________________________")>
+    <AMAAttribute(62, "Реквизиты_решения", "________________________")>
     <OfficeAddin.Action("Реквизиты решения/определения")>
     Protected caseAppointFoundation As Attribute
 
-    <OfficeAddin.Action("Sep12", "Sep12", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep12", "Sep12", OfficeAddin.ActionTypes.Empty)>
     Private sep12 As Object
 
     ''' <summary>
     ''' Uses id 17, the same id as caseVerdictDefinitionDate above.
     ''' </summary>
-    <GARTAROAttribute(17, "Дата_введения", "«__» _____ 20__ г.")>
+    <AMAAttribute(17, "Дата_введения", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Дата введения")>
     Protected BeginDate As Attribute
 
-    <GARTAROAttribute(636, "Дата_резолютивной_части_с_описанием", "«__» _____ 20__ г.")>
+    <AMAAttribute(636, "Дата_резолютивной_части_с_описанием", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Дата (резол. части) введения с описанием")>
     Protected TextProcStartResolute As Attribute
 
-    <GARTAROAttribute(144, "Дата_окончания", "«__» _____ 20__ г.")>
+    <AMAAttribute(144, "Дата_окончания", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Дата окончания")>
     Protected EndDate As Attribute
 
-    <GARTAROAttribute(613, "Дата_окончания_продления", "«__» _____ 20__ г.")>
+    <AMAAttribute(613, "Дата_окончания_продления", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Дата окончания/продления")>
     Protected EndContinueDate As Attribute
 
-    <OfficeAddin.Action("Sep2", "Sep2", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep2", "Sep2", OfficeAddin.ActionTypes.Empty)>
     Private sep2 As Object
 
-    <GARTAROAttribute(33, "Ссылка_на_решение_подр", "________________________")>
+    <AMAAttribute(33, "Ссылка_на_решение_подр", "________________________")>
     <OfficeAddin.Action("Ссылка на решение суда (подробно)")>
     Protected Foundations As Attribute
 
-    <GARTAROAttribute(846, "Ссылка_на_решение_подр2", "________________________")>
+    <AMAAttribute(846, "Ссылка_на_решение_подр2", "________________________")>
     <OfficeAddin.Action("Ссылка на решение суда (подробно, ио ау)")>
     Protected Foundations2 As Attribute
 
-    <GARTAROAttribute(519, "Ссылка_на_решение_расш", "________________________")>
+    <AMAAttribute(519, "Ссылка_на_решение_расш", "________________________")>
     <OfficeAddin.Action("Ссылка на решение суда (расширенная, со СНИЛС)")>
     Protected FoundationFull As Attribute
 
-    <GARTAROAttribute(847, "Ссылка_на_решение_расш2", "________________________")>
+    <AMAAttribute(847, "Ссылка_на_решение_расш2", "________________________")>
     <OfficeAddin.Action("Ссылка на решение суда (расширенная, со СНИЛС, ио ау)")>
     Protected FoundationFull2 As Attribute
 
-    <GARTAROAttribute(96, "Ссылка_на_решение_крат", "________________")>
+    <AMAAttribute(96, "Ссылка_на_решение_крат", "________________")>
     <OfficeAddin.Action("Ссылка на решение суда (кратко)")>
     Protected BeginFoundation As Attribute
 
-    <GARTAROAttribute(628, "Ссылка_на_решение_без_рекв", "________________")>
+    <AMAAttribute(628, "Ссылка_на_решение_без_рекв", "________________")>
     <OfficeAddin.Action("Ссылка на решение суда (без реквизитов)")>
     Protected FoundationsShort As Attribute
 
-    <GARTAROAttribute(696, "Ссылка_на_решение_время_заседания", "________________")>
+    <AMAAttribute(696, "Ссылка_на_решение_время_заседания", "________________")>
     <OfficeAddin.Action("Ссылка на решение суда (с временем заседания)")>
     Protected FoundationsWithSessionTime As Attribute
 
-    <OfficeAddin.Action("Sep22", "Sep22", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep22", "Sep22", OfficeAddin.ActionTypes.Empty)>
     Private sep22 As Object
 
-    <GARTAROAttribute(72, "Дата_утверждения_АУ", "«__» _____ 20__ г.")>
+    <AMAAttribute(72, "Дата_утверждения_АУ", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Дата утверждения управляющего")>
     Protected managerAppointDate As Attribute
 
-    <GARTAROAttribute(637, "Дата_резолютивной_части_утверждения_АУ", "«__» _____ 20__ г.")>
+    <AMAAttribute(637, "Дата_резолютивной_части_утверждения_АУ", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Дата резолютивной части утверждения управляющего")>
     Protected managerAppointResoluteDate As Attribute
 
-    <GARTAROAttribute(34, "Основание_действий_АУ", "________________________")>
+    <AMAAttribute(34, "Основание_действий_АУ", "________________________")>
     <OfficeAddin.Action("Основание действий управляющего")>
     Protected managerFoundation As Attribute
 
-    <GARTAROAttribute(619, "Основание_действий_АУ_сокр", "________________________")>
+    <AMAAttribute(619, "Основание_действий_АУ_сокр", "________________________")>
     <OfficeAddin.Action("Основание действий управляющего (сокр.)")>
     Protected managerFoundationShort As Attribute
 
-    <GARTAROAttribute(682, "Основание_действий_АУ_тип_документа_род_падеж", "________________________")>
+    <AMAAttribute(682, "Основание_действий_АУ_тип_документа_род_падеж", "________________________")>
     <OfficeAddin.Action("Тип документа основания действий АУ (род. падеж)")>
     Protected typeManagerFoundationNameGenetive As Attribute
 
-    <GARTAROAttribute(871, "Основание_утверждения_АУ_с_судом", "________________________")>
+    <AMAAttribute(871, "Основание_утверждения_АУ_с_судом", "________________________")>
     <OfficeAddin.Action("Основание утверждения АУ с судом")>
     Protected procedureAuFoundationWithCourt As Attribute
 
-    <OfficeAddin.Action("Sep3", "Sep3", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep3", "Sep3", OfficeAddin.ActionTypes.Empty)>
     Private sep3 As Object
 
     ''' <summary>
@@ -183,116 +183,116 @@ Public Class EProcedure
     Protected _insurance As EProcedureInsurance
     Protected _pub As EPublication
 
-    <GARTAROAttribute(610, "Дата_закрытия_реестра", "__.__.____ г.")>
+    <AMAAttribute(610, "Дата_закрытия_реестра", "__.__.____ г.")>
     <OfficeAddin.Action("Дата закрытия реестра")>
     Protected registryCloseDate As Attribute
 
-    <GARTAROAttribute(647, "Дата_закрытия_реестра_с_расш", "__.__.____ г.")>
+    <AMAAttribute(647, "Дата_закрытия_реестра_с_расш", "__.__.____ г.")>
     <OfficeAddin.Action("Дата закрытия реестра с расшифровкой")>
     Protected registryCloseDateWithTexts As Attribute
 
-    <GARTAROAttribute(616, "Инфо_о_реестре_РИ", "________________________")>
+    <AMAAttribute(616, "Инфо_о_реестре_РИ", "________________________")>
     <OfficeAddin.Action("Информация о реестре кредиторов (РИ)")>
     Protected registryInfoRI As Attribute
 
-    <GARTAROAttribute(667, "Таблица_распоряжения_субсидиаркой", "________________________")>
+    <AMAAttribute(667, "Таблица_распоряжения_субсидиаркой", "________________________")>
     <OfficeAddin.Action("Таблица распоряжения субсидиарной ответственностью")>
     Protected registrySubsidiaryTable As Attribute
 
-    <GARTAROAttribute(784, "Таблица_инвентаризация_денежных_средств_КМ", "________________________")>
+    <AMAAttribute(784, "Таблица_инвентаризация_денежных_средств_КМ", "________________________")>
     <OfficeAddin.Action("Таблица инвентаризация денежных средств (КМ)")>
     Protected cashAssetsTable As Attribute
 
-    <OfficeAddin.Action("Sep23", "Sep23", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep23", "Sep23", OfficeAddin.ActionTypes.Empty)>
     Private sep23 As Object
 
     <OfficeAddin.Action("Заявитель")>
-    <GARTAROAttribute(442, "Заявитель", "«__» _____ 20__ г.")>
+    <AMAAttribute(442, "Заявитель", "«__» _____ 20__ г.")>
     Protected managerDeclarant As Attribute
 
-    <GARTAROAttribute(693, "Дата_принятия_заявления", "__.__.____ г.")>
+    <AMAAttribute(693, "Дата_принятия_заявления", "__.__.____ г.")>
     <OfficeAddin.Action("Дата принятия заявления")>
     Protected declarationAcceptanceDate As Attribute
 
-    <GARTAROAttribute(656, "Два_года_до_принятия_заявления", "«__» _____ 20__ г.")>
+    <AMAAttribute(656, "Два_года_до_принятия_заявления", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Два года до даты принятия заявления")>
     Protected yearBeforeDeclarationDate As Attribute
 
-    <GARTAROAttribute(625, "Три_года_до_принятия_заявления", "«__» _____ 20__ г.")>
+    <AMAAttribute(625, "Три_года_до_принятия_заявления", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Три года до даты принятия заявления")>
     Protected declarationDate As Attribute
 
-    <GARTAROAttribute(681, "Три_года_до_принятия_заявления_только_год", "«__» _____ 20__ г.")>
+    <AMAAttribute(681, "Три_года_до_принятия_заявления_только_год", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Три года до даты принятия заявления (только год)")>
     Protected declarationDateYear As Attribute
 
-    <OfficeAddin.Action("Sep34", "Sep34", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep34", "Sep34", OfficeAddin.ActionTypes.Empty)>
     Private sep34 As Object
 
-    <GARTAROAttribute(632, "Сообщение_в_Коммерсант_о_торгах", "«__» _____ 20__ г.")>
+    <AMAAttribute(632, "Сообщение_в_Коммерсант_о_торгах", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Сообщение в Коммерсантъ о торгах")>
     Protected messageTrade As Attribute
 
-    <OfficeAddin.Action("Sep33", "Sep33", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep33", "Sep33", OfficeAddin.ActionTypes.Empty)>
     Private sep33 As Object
 
-    <GARTAROAttribute(649, "Сумма_не_погашенных_текущих_требований", "«__» _____ 20__ г.")>
+    <AMAAttribute(649, "Сумма_не_погашенных_текущих_требований", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Сумма не погашенных текущих требований")>
     Protected registryCurrentTotalSum As Attribute
 
-    <GARTAROAttribute(650, "Сумма_не_погашенных_требований_кредиторов", "«__» _____ 20__ г.")>
+    <AMAAttribute(650, "Сумма_не_погашенных_требований_кредиторов", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Сумма не погашенных требований кредиторов")>
     Protected registryClaimSum As Attribute
 
-    <GARTAROAttribute(651, "Общая_сумма_не_погашенных_требований_кредиторов", "«__» _____ 20__ г.")>
+    <AMAAttribute(651, "Общая_сумма_не_погашенных_требований_кредиторов", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Общая сумма не погашенных требований кредиторов")>
     Protected registryTotalSum As Attribute
 
-    <GARTAROAttribute(751, "Ссылка_на_пункт_2_статьи_20.6", "")>
+    <AMAAttribute(751, "Ссылка_на_пункт_2_статьи_20.6", "")>
     <OfficeAddin.Action("Ссылка на пункт 2 статьи 20.6")>
     Protected reference_20_6 As Attribute
 
-    <GARTAROAttribute(752, "Ссылка_на_пункт_2_статьи_20.7", "")>
+    <AMAAttribute(752, "Ссылка_на_пункт_2_статьи_20.7", "")>
     <OfficeAddin.Action("Ссылка на пункт 2 статьи 20.7")>
     Protected reference_20_7 As Attribute
 
-    <GARTAROAttribute(753, "Список_непогашенных_расходов_АУ", "")>
+    <AMAAttribute(753, "Список_непогашенных_расходов_АУ", "")>
     <OfficeAddin.Action("Список непогашенных расходов АУ")>
     Protected expenses_list_with_text As Attribute
 
-    <GARTAROAttribute(754, "Доп_текст_о_возмещении_расходов_АУ", "")>
+    <AMAAttribute(754, "Доп_текст_о_возмещении_расходов_АУ", "")>
     <OfficeAddin.Action("Доп. текст о возмещении расходов АУ")>
     Protected recovery_addition_text As Attribute
 
-    <GARTAROAttribute(755, "Фиксированное_вознаграждение_АУ", "____________")>
+    <AMAAttribute(755, "Фиксированное_вознаграждение_АУ", "____________")>
     <OfficeAddin.Action("Фиксированное вознаграждение АУ")>
     Protected fixed_reward As Attribute
 
-    <GARTAROAttribute(792, "Причина_продления_срока_процедуры", "____________")>
+    <AMAAttribute(792, "Причина_продления_срока_процедуры", "____________")>
     <OfficeAddin.Action("Причина продления срока процедуры")>
     Protected procedure_continue_reason As Attribute
 
-    <GARTAROAttribute(860, "Сумма_на_депозите", "____________")>
+    <AMAAttribute(860, "Сумма_на_депозите", "____________")>
     <OfficeAddin.Action("Сумма на депозите")>
     Protected summ_on_deposit As Attribute
 
 
-    <GARTAROAttribute(861, "Финансирование_банкротства", "")>
+    <AMAAttribute(861, "Финансирование_банкротства", "")>
     <OfficeAddin.Action("Финансирование банкротства")>
     Protected bankruptcy_financing As Attribute
 
-    <OfficeAddin.Action("Sep4", "Sep4", OfficeAddin.ActionTypes.Separator)>
+    <OfficeAddin.Action("Sep4", "Sep4", OfficeAddin.ActionTypes.Empty)>
     Private sep4 As Object
 
-    <GARTAROAttribute(873, "Приложения_для_отчета_АУ", "")>
+    <AMAAttribute(873, "Приложения_для_отчета_АУ", "")>
     <OfficeAddin.Action("Приложение для отчета АУ")>
     Protected report_attachment As Attribute
 
-    <GARTAROAttribute(874, "Дата_отчета_АУ", "__.__.____ г.")>
+    <AMAAttribute(874, "Дата_отчета_АУ", "__.__.____ г.")>
     <OfficeAddin.Action("Дата отчета АУ")>
     Protected mass_report_au_document_date As Attribute
     ''' <summary>
-    ''' This list is kept by hand and nothing ties it to the GARTAROAttribute ids declared
+    ''' This list is kept by hand and nothing ties it to the AMAAttribute ids declared
     ''' above. A new attribute's id has to be added here explicitly. It holds 40 ids;
     ''' ParamIdentities appends the children's ids after them.
     ''' </summary>
@@ -422,17 +422,17 @@ End Class
 
 <OfficeAddin.Action("Реестры", "Реестры")>
 Public Class ERegisters
-    Inherits GARTAROElement
+    Inherits AMAElement
 
-    <GARTAROAttribute(853, "Реестр_исходящих", "________________________")>
+    <AMAAttribute(853, "Реестр_исходящих", "________________________")>
     <OfficeAddin.Action("Реестр исходящих")>
     Protected mailoutTable As Attribute
 
-    <GARTAROAttribute(854, "Реестр_входящих", "________________________")>
+    <AMAAttribute(854, "Реестр_входящих", "________________________")>
     <OfficeAddin.Action("Реестр входящих")>
     Protected mailinTable As Attribute
 
-    <GARTAROAttribute(855, "Реестр_требований_кредиторов", "________________________")>
+    <AMAAttribute(855, "Реестр_требований_кредиторов", "________________________")>
     <OfficeAddin.Action("Реестр требований кредиторов")>
     Protected creditorClaimsTable As Attribute
     ''' <summary>

@@ -159,7 +159,7 @@ Public Class EAssembly
     Protected AssemblyTime As Attribute
     '4
     ' делаем разделитель
-    <OfficeAddin.Action("Sep30", "Sep30", OfficeAddin.ActionTypes.AttributeCollapse)>
+    <OfficeAddin.Action("Sep30", "Sep30", OfficeAddin.ActionTypes.Empty)>
     Private separator30 = Nothing
     '5
     ' для ознакомления с материалами
@@ -187,7 +187,7 @@ Public Class EAssembly
     Protected AssemblyTimeInfo As Attribute
     '9
     ' делаем разделитель
-    <OfficeAddin.Action("Sep31", "Sep31", OfficeAddin.ActionTypes.AttributeCollapse)>
+    <OfficeAddin.Action("Sep31", "Sep31", OfficeAddin.ActionTypes.Empty)>
     Private separator31 = Nothing
     '10
     ' регистрация участников собрания 
@@ -204,7 +204,7 @@ Public Class EAssembly
     Protected AssemblyRegEnd As Attribute
     '13
     ' делаем разделитель
-    <OfficeAddin.Action("Sep32", "Sep32", OfficeAddin.ActionTypes.AttributeCollapse)>
+    <OfficeAddin.Action("Sep32", "Sep32", OfficeAddin.ActionTypes.Empty)>
     Private separator32 = Nothing
     '14
     ' выводим повестку 
@@ -219,7 +219,7 @@ Public Class EAssembly
 
     '16
     ' делаем разделитель
-    <OfficeAddin.Action("Sep33", "Sep33", OfficeAddin.ActionTypes.AttributeCollapse)>
+    <OfficeAddin.Action("Sep33", "Sep33", OfficeAddin.ActionTypes.Empty)>
     Private separator33 = Nothing
 
     '17
@@ -229,7 +229,7 @@ Public Class EAssembly
     Protected LastAssemblyDateForContinieRI As Attribute
     '18
     ' делаем разделитель
-    <OfficeAddin.Action("Sep34", "Sep34", OfficeAddin.ActionTypes.AttributeCollapse)>
+    <OfficeAddin.Action("Sep34", "Sep34", OfficeAddin.ActionTypes.Empty)>
     Private separator34 = Nothing
     '19
 
@@ -345,7 +345,7 @@ Public Class ERepresentative
     Protected UchsobrName As Attribute
 
     ' делаем разделитель
-    <OfficeAddin.Action("Sep32", "Sep32", OfficeAddin.ActionTypes.AttributeCollapse)>
+    <OfficeAddin.Action("Sep32", "Sep32", OfficeAddin.ActionTypes.Empty)>
     Private separator32 = Nothing
     '4
     ' ПРЕДСТАВИТЕЛЬ или ФИО участник собрания

@@ -157,7 +157,7 @@ Public Class TemplatesFM
     End Function
 
 
-    Public Shared Function CloneTemplate(ByVal templatename As String, ByVal baseRow As GARTARO.Data.DocumentGroupValuesDS.DocumentGroupValuesRow) As String
+    Public Shared Function CloneTemplate(ByVal templatename As String, ByVal baseRow As OBVEVO.Data.DocumentGroupValuesDS.DocumentGroupValuesRow) As String
         Try
             Dim baseFileName As String
             If (baseRow.Isref_document_idNull) Then
@@ -165,7 +165,7 @@ Public Class TemplatesFM
             Else
                 ' A row that references another document uses that document's template and custom
                 ' flag instead of its own.
-                Dim baseRowDoc As GARTARO.Data.DocumentDS.DocumentRow = Data.BO.DocumentBO.GetById(baseRow.ref_document_id).Document(0)
+                Dim baseRowDoc As OBVEVO.Data.DocumentDS.DocumentRow = Data.BO.DocumentBO.GetById(baseRow.ref_document_id).Document(0)
                 baseFileName = FullTemplateFileName(baseRowDoc.template, baseRowDoc.custom)
             End If
             Dim result As String = UserTemplateFileName(templatename)

@@ -11,8 +11,8 @@ Imports OBVEVO.Data
 Imports OBVEVO.FM
 Imports System.Text.RegularExpressions
 Imports OBVEVO.Domain.CreditorMeetings
-Imports GARTARO.Data.CS.CreditorMeeting
-Imports GARTARO.Data.CS.CreditorMeeting.[Interface]
+Imports OBVEVO.Data.CS.CreditorMeeting
+Imports OBVEVO.Data.CS.CreditorMeeting.[Interface]
 Imports log4net
 
 Namespace BO

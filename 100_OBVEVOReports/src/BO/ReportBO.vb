@@ -24,7 +24,7 @@ Imports log4net.Config
 Imports GARTARO.Domain
 Imports OBVEVO.Domain.DebtorFamily
 Imports OBVEVO.Domain.PassportDocument
-Imports GARTARO.Data.CS
+Imports OBVEVO.Data.CS
 Imports OBVEVO.Common.CS
 Imports AMA.FM
 Imports Slepov.Russian.СуммаПрописью
