@@ -314,14 +314,14 @@ Namespace OBVEVO.Interop
             ''' Returns Nothing, so the t passed to AddLegalPerson, AddNaturalPerson and the item
             ''' methods is Nothing here.
             ''' </summary>
-            Public Function StartTransaction() As GARTARO.Common.CS.BLL.ITransaction Implements GALRIRIX.Economic.Subjects.IESHome.StartTransaction
+            Public Function StartTransaction() As OBVEVO.Common.CS.BLL.ITransaction Implements GALRIRIX.Economic.Subjects.IESHome.StartTransaction
                 Return Nothing
             End Function
 
-            Public ReadOnly Property TimeProvider As GARTARO.Common.CS.ITimeProvider Implements GALRIRIX.Economic.Subjects.IESHome.TimeProvider
+            Public ReadOnly Property TimeProvider As OBVEVO.Common.CS.ITimeProvider Implements GALRIRIX.Economic.Subjects.IESHome.TimeProvider
                 Get
                     ' A new SimpleTimeProvider is created on every read.
-                    Return New GARTARO.Common.CS.SimpleTimeProvider()
+                    Return New OBVEVO.Common.CS.SimpleTimeProvider()
                 End Get
             End Property
 

@@ -68,7 +68,7 @@ Public Class FormImportProcedure
             btnNext.Enabled = False
         End If
 
-        linkChooseManager.Init(New LookupSettings("Выбор АУ", New LookupFilter() {LFilters.Managers}, TypeLookup.SingleSelection), True)
+        linkChooseManager.Init(New LookupSettings("Выбор АУ", New LookupFilter() {LFilters.Managers}, TypeLookup.Lookup), True)
         ' The order matters: index 0 is the section step, and index 1 is the progress step that
         ' btnNext_Click shows.
         m_StepPanels.Add(pnlWithCheckBox)

@@ -15,7 +15,7 @@ Public Class FormMassaImport1C
     Private myEndCalculatedРеriod As Date
     Private myErrorPeriod As String
     Private myGroupTree As ItemGroupDS
-    Private myKmForImport As KmImport.typeKM = 0
+    Private myKmForImport As GALRIRIX.KmImport.typeKM = 0
 
     Sub New(ByVal ManProcID As Guid)
         Me.New(Date.Now, ManProcID)
@@ -54,7 +54,7 @@ Public Class FormMassaImport1C
         FillAssetGroup()
         ' The 1C group list is enabled only for fixed assets; disabling it clears its selection
         ' through EventCheckEnable.
-        ComboBox1cGroup.Enabled = myKmForImport = KmImport.typeKM.OS
+        ComboBox1cGroup.Enabled = myKmForImport = GALRIRIX.KmImport.typeKM.OS
         btnOk.Enabled = ValidateOk()
     End Sub
 
@@ -64,7 +64,7 @@ Public Class FormMassaImport1C
 #End Region
 
     ''' <summary>
-    ''' Items must implement KmImport.IEnumItem, or SelectItem1cGroup fails on the cast.
+    ''' Items must implement GALRIRIX.KmImport.IEnumItem, or SelectItem1cGroup fails on the cast.
     ''' </summary>
     Public Sub Fill1cGroup(ByVal groups As IList)
         ComboBox1cGroup.Items.Clear()
@@ -81,15 +81,15 @@ Public Class FormMassaImport1C
             myKmForImport = TypeKmForImport()
             Dim igId As SystemItemGroups
             Select Case myKmForImport
-                Case KmImport.typeKM.OS
+                Case GALRIRIX.KmImport.typeKM.OS
                     igId = SystemItemGroups.OS
-                Case KmImport.typeKM.Material
+                Case GALRIRIX.KmImport.typeKM.Material
                     igId = SystemItemGroups.Resources
-                Case KmImport.typeKM.Money
+                Case GALRIRIX.KmImport.typeKM.Money
                     igId = SystemItemGroups.CashAssets
-                Case KmImport.typeKM.WorkInProcess
+                Case GALRIRIX.KmImport.typeKM.WorkInProcess
                     igId = SystemItemGroups.Others
-                Case KmImport.typeKM.NDS
+                Case GALRIRIX.KmImport.typeKM.NDS
                     igId = SystemItemGroups.NDS
                 ' Receivables and no selection have no target group, so the list is disabled and
                 ' cleared.
@@ -144,29 +144,29 @@ Public Class FormMassaImport1C
         End Set
     End Property
 
-    Public Function TypeKmForImport() As KmImport.typeKM
-        If ComboBoxKmImport.SelectedIndex < 0 Then Return KmImport.typeKM.None
+    Public Function TypeKmForImport() As GALRIRIX.KmImport.typeKM
+        If ComboBoxKmImport.SelectedIndex < 0 Then Return GALRIRIX.KmImport.typeKM.None
         ' Matching is by display text, so these strings must stay identical to the designer's item
         ' list.
         Select Case CType(ComboBoxKmImport.SelectedItem, String)
             Case "Основные средства"
-                Return KmImport.typeKM.OS
+                Return GALRIRIX.KmImport.typeKM.OS
             Case "Незавершенное строительство"
-                Return KmImport.typeKM.WorkInProcess
+                Return GALRIRIX.KmImport.typeKM.WorkInProcess
             Case "Материалы"
-                Return KmImport.typeKM.Material
+                Return GALRIRIX.KmImport.typeKM.Material
             Case "Денежные средства"
-                Return KmImport.typeKM.Money
+                Return GALRIRIX.KmImport.typeKM.Money
             Case "Дебиторская задолженность"
-                Return KmImport.typeKM.DebtorDepts
+                Return GALRIRIX.KmImport.typeKM.DebtorDepts
             Case "НДС (Налог на добавленную стоимость)"
-                Return KmImport.typeKM.NDS
+                Return GALRIRIX.KmImport.typeKM.NDS
             Case Else
-                Return KmImport.typeKM.None
+                Return GALRIRIX.KmImport.typeKM.None
         End Select
     End Function
-    Public Function SelectItem1cGroup() As KmImport.IEnumItem
-        Return CType(ComboBox1cGroup.SelectedItem, KmImport.IEnumItem)
+    Public Function SelectItem1cGroup() As GALRIRIX.KmImport.IEnumItem
+        Return CType(ComboBox1cGroup.SelectedItem, GALRIRIX.KmImport.IEnumItem)
     End Function
     Public Function SelectItemAssistantGroup() As ItemGroupDS.ItemGroupRow
         If Not ComboBoxAssetGroup.Enabled Then Return Nothing

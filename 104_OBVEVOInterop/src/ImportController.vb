@@ -109,7 +109,7 @@ Namespace OBVEVO.Interop
                 LogWriter.WriteLogText("Импорт конкурсной массы начат.")
 
                 LogWriter.WriteLogText(String.Format("Импорт объектов основныx средств из файла {0} в группу {1}", Me.m_LineParser.DocParser.DocReader.FileName, m_ItemAssistantGroup.name))
-                Dim osImportBO = New AMA.Interop.KmImport.OSImportBO(m_User, Me.m_ItemAssistantGroup.group_id, Nothing)
+                Dim osImportBO = New OBVEVO.Interop.KmImport.OSImportBO(m_User, Me.m_ItemAssistantGroup.group_id, Nothing)
 
                 osImportBO.logReport = LogWriter
                 LoadData(osImportBO, "При добавлении импортированных объектов основных средств, произошла ошибка.")
@@ -129,7 +129,7 @@ Namespace OBVEVO.Interop
                 LogWriter.WriteLogText("Импорт конкурсной массы начат.")
 
                 LogWriter.WriteLogText(String.Format("Импорт дебиторской задолженности из файла {0}", m_LineParser.DocParser.DocReader.FileName))
-                Dim deptorsDebtsImportBO = New AMA.Interop.KmImport.DeptorsDebtsImportBO(m_User)
+                Dim deptorsDebtsImportBO = New OBVEVO.Interop.KmImport.DeptorsDebtsImportBO(m_User)
 
                 deptorsDebtsImportBO.logReport = LogWriter
                 LoadData(deptorsDebtsImportBO, "При добавлении импортированной дебиторской задолженности, произошла ошибка.")
@@ -147,7 +147,7 @@ Namespace OBVEVO.Interop
 
                 LogWriter.WriteLogText(String.Format("Импорт данных конкурсной массы из файла {0} в группу {1}", Me.m_LineParser.DocParser.DocReader.FileName, m_ItemAssistantGroup.name))
 
-                Dim materialImportBO = New AMA.Interop.KmImport.MaterialImportBO(m_User, Me.m_ItemAssistantGroup.group_id)
+                Dim materialImportBO = New OBVEVO.Interop.KmImport.MaterialImportBO(m_User, Me.m_ItemAssistantGroup.group_id)
                 materialImportBO.logReport = LogWriter
                 LoadData(materialImportBO, "При добавлении конкурсной массы произошла ошибка.")
 

@@ -17,7 +17,7 @@ Namespace OBVEVO.Interop
         Private engine As GALRIRIX.KmImport.BaseImporter
         Private ReadOnly ManProcID As Guid
 
-        Private logRep As New GARTARO.Common.WriteLog
+        Private logRep As New OBVEVO.Common.WriteLog
         Private log As log4net.ILog = log4net.LogManager.GetLogger(GetType(Km_Import_1c))
 
         Private dtItemGroup As ItemGroupDS.ItemGroupRow
@@ -81,7 +81,7 @@ Namespace OBVEVO.Interop
                 ' Nothing means reading the 1C group enumeration failed, which GetGroupOS has
                 ' already logged, and the import stops here.
                 If Not groupList Is Nothing Then
-                    Dim _start As Date = GARTARO.Data.BO.ManagerProcedureBO.GetByManProcId(Me.ManProcID).ManagerProcedure(0).procedure_start
+                    Dim _start As Date = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(Me.ManProcID).ManagerProcedure(0).procedure_start
                     Dim Frm As New FormMassaImport1C(_start, ManProcID)
                     Frm.Fill1cGroup(groupList)
                     ' WorkEndCalculatedPeriod also logs the date, so it is in the report before
@@ -289,7 +289,7 @@ Namespace OBVEVO.Interop
             End Try
             Return True
         End Function
-        Public ReadOnly Property logReport() As GARTARO.Common.WriteLog
+        Public ReadOnly Property logReport() As OBVEVO.Common.WriteLog
             Get
                 Return Me.logRep
             End Get

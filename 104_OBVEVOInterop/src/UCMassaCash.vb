@@ -25,7 +25,7 @@ Public Class UCMassaCash
     ''' then copies into the row.
     ''' </summary>
     Protected Overrides Function GetBank() As GALRIRIX.Economic.Import.UIParameter
-        Dim frm = New UIBase.Lookup.StandartLookup.FormLookup(New UIBase.Lookup.LookupSettings("Выбор банка", {UIBase.Lookup.LFilters.ContactsBank}, UIBase.Lookup.TypeLookup.Individual))
+        Dim frm = New UIBase.Lookup.StandartLookup.FormLookup(New UIBase.Lookup.LookupSettings("Выбор банка", {UIBase.Lookup.LFilters.ContactsBank}, UIBase.Lookup.TypeLookup.Lookup))
 
         Dim parameter As Economic.Import.UIParameter
         If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then

@@ -28,7 +28,7 @@ Public Class UCMassaDeptorsDebt
     ''' becomes the display name, and the postal fields form the full address.
     ''' </summary>
     Protected Overrides Function GetDebitor() As GALRIRIX.Economic.Objects.Massa.UIParameterDebitor
-        Dim frm As UIBase.Lookup.StandartLookup.FormLookup = New UIBase.Lookup.StandartLookup.FormLookup(New UIBase.Lookup.LookupSettings("Выбор дебитора", {UIBase.Lookup.LSuiteFilters.ContactsAndChildren}, UIBase.Lookup.TypeLookup.Individual))
+        Dim frm As UIBase.Lookup.StandartLookup.FormLookup = New UIBase.Lookup.StandartLookup.FormLookup(New UIBase.Lookup.LookupSettings("Выбор дебитора", {UIBase.Lookup.LSuiteFilters.ContactsAndChildren}, UIBase.Lookup.TypeLookup.Lookup))
 
         Dim parameter As Economic.Objects.Massa.UIParameterDebitor
         If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then

@@ -10,11 +10,11 @@ Namespace OBVEVO.Interop
 Public Class ContactPerson
     Implements GALRIRIX.Economic.Subjects.IPhoned, GALRIRIX.Economic.Subjects.IFullAddressed, GALRIRIX.Economic.Import.ICustomFields, GALRIRIX.Economic.Import.INoteable, GALRIRIX.Economic.Subjects.ISubject, GALRIRIX.Economic.Subjects.IRussianTaxInfo, GALRIRIX.Economic.Subjects.IManaged
 
-    Protected _contact As GARTARO.Data.ContactDS.ContactRow
+    Protected _contact As OBVEVO.Data.ContactDS.ContactRow
     Protected _address_legal As ContactAddressLegal
     Protected _address_post As ContactAddressPost
 
-    Public Sub New(ByVal contact As GARTARO.Data.ContactDS.ContactRow)
+    Public Sub New(ByVal contact As OBVEVO.Data.ContactDS.ContactRow)
         _contact = contact
         ' This runs for every wrapped row, so simply creating an adapter writes to the row, even
         ' if nothing else is ever set.
@@ -25,11 +25,11 @@ Public Class ContactPerson
     ''' <summary>
     ''' Does nothing: the wrapped row is neither removed nor put into edit mode by this call.
     ''' </summary>
-    Public Sub Delete(ByVal t As GARTARO.Common.CS.BLL.ITransaction) Implements GALRIRIX.Economic.Subjects.ISubject.Delete
+    Public Sub Delete(ByVal t As OBVEVO.Common.CS.BLL.ITransaction) Implements GALRIRIX.Economic.Subjects.ISubject.Delete
 
     End Sub
 
-    Public Sub StartEdit(ByVal t As GARTARO.Common.CS.BLL.ITransaction) Implements GALRIRIX.Economic.Subjects.ISubject.StartEdit
+    Public Sub StartEdit(ByVal t As OBVEVO.Common.CS.BLL.ITransaction) Implements GALRIRIX.Economic.Subjects.ISubject.StartEdit
 
     End Sub
 
@@ -320,7 +320,7 @@ Public Class LegalPerson
 
 #End Region
 
-    Public Sub New(ByVal contact As GARTARO.Data.ContactDS.ContactRow)
+    Public Sub New(ByVal contact As OBVEVO.Data.ContactDS.ContactRow)
         MyBase.New(contact)
     End Sub
 
@@ -416,7 +416,7 @@ Public Class NaturalPerson
     End Property
 #End Region
 
-    Public Sub New(ByVal contact As GARTARO.Data.ContactDS.ContactRow)
+    Public Sub New(ByVal contact As OBVEVO.Data.ContactDS.ContactRow)
         MyBase.New(contact)
     End Sub
 
@@ -425,9 +425,9 @@ End Class
 Public Class ContactPassport
     Implements GALRIRIX.Economic.Subjects.INaturalPersonPassportInfo
 
-    Private _contact As GARTARO.Data.ContactDS.ContactRow
+    Private _contact As OBVEVO.Data.ContactDS.ContactRow
 
-    Public Sub New(ByVal contact As GARTARO.Data.ContactDS.ContactRow)
+    Public Sub New(ByVal contact As OBVEVO.Data.ContactDS.ContactRow)
         Me._contact = contact
     End Sub
 
@@ -486,9 +486,9 @@ End Class
 Public Class ContactAddressLegal
     Implements GALRIRIX.Economic.Subjects.IAddress
 
-    Private _contact As GARTARO.Data.ContactDS.ContactRow
+    Private _contact As OBVEVO.Data.ContactDS.ContactRow
 
-    Public Sub New(ByVal contact As GARTARO.Data.ContactDS.ContactRow)
+    Public Sub New(ByVal contact As OBVEVO.Data.ContactDS.ContactRow)
         Me._contact = contact
     End Sub
 
@@ -545,9 +545,9 @@ End Class
 Public Class ContactAddressPost
     Implements GALRIRIX.Economic.Subjects.IAddress
 
-    Private _contact As GARTARO.Data.ContactDS.ContactRow
+    Private _contact As OBVEVO.Data.ContactDS.ContactRow
 
-    Public Sub New(ByVal contact As GARTARO.Data.ContactDS.ContactRow)
+    Public Sub New(ByVal contact As OBVEVO.Data.ContactDS.ContactRow)
         Me._contact = contact
     End Sub
 

@@ -15,7 +15,7 @@ Namespace OBVEVO.Interop.Controllers
 		''' listed. The address headers always appear, while the phone and bank blocks, and their
 		''' blank separator line, appear only when one of their fields is set.
 		''' </summary>
-		Private Shared Function GetContactProperties(ByVal contact As GARTARO.Data.ContactDS.ContactRow) As String
+		Private Shared Function GetContactProperties(ByVal contact As OBVEVO.Data.ContactDS.ContactRow) As String
 			Dim result As New StringBuilder
 			result.AppendFormat("Свойства контрагента до импорта {0}", Date.Now.ToString())
 			If Not contact.IsContactFullNameNull Then
@@ -183,7 +183,7 @@ Namespace OBVEVO.Interop.Controllers
 		 ByVal importProcedureSetting As ImportProcedureSetting)
 			Select Case reader.Name
 				Case importProcedureData.ManagerProcedureDS.ManagerProcedure.TableName
-					Dim row As GARTARO.Data.ManagerProcedureDS.ManagerProcedureRow
+					Dim row As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow
 					row = importProcedureData.ManagerProcedureDS.ManagerProcedure.NewManagerProcedureRow
 					ExportImportProcedureController.FillDataInManagerProcedureRow(reader, importProcedureData.ManagerProcedureDS, row)
 					' When notes are not imported, the free-text field is cleared before the row
@@ -193,8 +193,8 @@ Namespace OBVEVO.Interop.Controllers
 					End If
 					importProcedureData.ManagerProcedureDS.ManagerProcedure.AddManagerProcedureRow(row)
 				Case importProcedureData.DebtorDS.Deptor.TableName
-					Dim row As GARTARO.Data.DeptorDS.DeptorRow
-					row = CType(importProcedureData.DebtorDS.Deptor.NewRow, GARTARO.Data.DeptorDS.DeptorRow)
+					Dim row As OBVEVO.Data.DeptorDS.DeptorRow
+					row = CType(importProcedureData.DebtorDS.Deptor.NewRow, OBVEVO.Data.DeptorDS.DeptorRow)
 					ExportImportProcedureController.FillDataInRow(reader, importProcedureData.DebtorDS.Deptor.Columns, row)
 					importProcedureData.DebtorDS.Deptor.AddDeptorRow(row)
 				' Declension entries without an id or data are dropped. Dictionary.Add throws on a
@@ -206,22 +206,22 @@ Namespace OBVEVO.Interop.Controllers
 						importProcedureData.DeclensionDictionary.Add(fioId, fioInfo)
 					End If
 				Case importProcedureData.ManagerProcedureTeamDS.ManagerProcedureTeam.TableName
-					Dim row As GARTARO.Data.ManagerProcedureTeamDS.ManagerProcedureTeamRow
-					row = CType(importProcedureData.ManagerProcedureTeamDS.ManagerProcedureTeam.NewRow, GARTARO.Data.ManagerProcedureTeamDS.ManagerProcedureTeamRow)
+					Dim row As OBVEVO.Data.ManagerProcedureTeamDS.ManagerProcedureTeamRow
+					row = CType(importProcedureData.ManagerProcedureTeamDS.ManagerProcedureTeam.NewRow, OBVEVO.Data.ManagerProcedureTeamDS.ManagerProcedureTeamRow)
 					ExportImportProcedureController.FillDataInRow(reader, importProcedureData.ManagerProcedureTeamDS.ManagerProcedureTeam.Columns, row)
 					importProcedureData.ManagerProcedureTeamDS.ManagerProcedureTeam.AddManagerProcedureTeamRow(row)
 				Case importProcedureData.WorkerDS.Worker.TableName
-					Dim row As GARTARO.Data.WorkerDS.WorkerRow
-					row = CType(importProcedureData.WorkerDS.Worker.NewRow, GARTARO.Data.WorkerDS.WorkerRow)
+					Dim row As OBVEVO.Data.WorkerDS.WorkerRow
+					row = CType(importProcedureData.WorkerDS.Worker.NewRow, OBVEVO.Data.WorkerDS.WorkerRow)
 					ExportImportProcedureController.FillDataInRow(reader, importProcedureData.WorkerDS.Worker.Columns, row)
 					importProcedureData.WorkerDS.Worker.AddWorkerRow(row)
 				Case importProcedureData.DebtorAccountDS.DeptorAccount.TableName
-					Dim row As GARTARO.Data.DeptorAccountDS.DeptorAccountRow
-					row = CType(importProcedureData.DebtorAccountDS.DeptorAccount.NewRow, GARTARO.Data.DeptorAccountDS.DeptorAccountRow)
+					Dim row As OBVEVO.Data.DeptorAccountDS.DeptorAccountRow
+					row = CType(importProcedureData.DebtorAccountDS.DeptorAccount.NewRow, OBVEVO.Data.DeptorAccountDS.DeptorAccountRow)
 					ExportImportProcedureController.FillDataInRow(reader, importProcedureData.DebtorAccountDS.DeptorAccount.Columns, row)
 					importProcedureData.DebtorAccountDS.DeptorAccount.AddDeptorAccountRow(row)
 				Case importProcedureData.ContactDS.Contact.TableName
-					Dim row As GARTARO.Data.ContactDS.ContactRow
+					Dim row As OBVEVO.Data.ContactDS.ContactRow
 					row = importProcedureData.ContactDS.Contact.NewContactRow
 					ExportImportProcedureController.FillDataInRow(reader, importProcedureData.ContactDS.Contact.Columns, row)
 					If Not importProcedureSetting.ImportNotes Then
@@ -229,30 +229,30 @@ Namespace OBVEVO.Interop.Controllers
 					End If
 					importProcedureData.ContactDS.Contact.AddContactRow(row)
 				Case importProcedureData.CommitmentDS.Commitment.TableName
-					Dim row As GARTARO.Data.CommitmentDS.CommitmentRow
-					row = CType(importProcedureData.CommitmentDS.Commitment.NewRow, GARTARO.Data.CommitmentDS.CommitmentRow)
+					Dim row As OBVEVO.Data.CommitmentDS.CommitmentRow
+					row = CType(importProcedureData.CommitmentDS.Commitment.NewRow, OBVEVO.Data.CommitmentDS.CommitmentRow)
 					ExportImportProcedureController.FillDataInRow(reader, importProcedureData.CommitmentDS.Commitment.Columns, row)
 					importProcedureData.CommitmentDS.Commitment.AddCommitmentRow(row)
 				Case importProcedureData.SuggestionDS.Suggestion.TableName
-					Dim row As GARTARO.Data.SuggestionDS.SuggestionRow
-					row = CType(importProcedureData.SuggestionDS.Suggestion.NewRow, GARTARO.Data.SuggestionDS.SuggestionRow)
+					Dim row As OBVEVO.Data.SuggestionDS.SuggestionRow
+					row = CType(importProcedureData.SuggestionDS.Suggestion.NewRow, OBVEVO.Data.SuggestionDS.SuggestionRow)
 					ExportImportProcedureController.FillDataInRow(reader, importProcedureData.SuggestionDS.Suggestion.Columns, row)
 					importProcedureData.SuggestionDS.Suggestion.AddSuggestionRow(row)
 				Case importProcedureData.AccountDS.AccountCategory.TableName
-					Dim row As GARTARO.Data.AccountDS.AccountCategoryRow
-					row = CType(importProcedureData.AccountDS.AccountCategory.NewRow, GARTARO.Data.AccountDS.AccountCategoryRow)
+					Dim row As OBVEVO.Data.AccountDS.AccountCategoryRow
+					row = CType(importProcedureData.AccountDS.AccountCategory.NewRow, OBVEVO.Data.AccountDS.AccountCategoryRow)
 					ExportImportProcedureController.FillDataInRow(reader, importProcedureData.AccountDS.AccountCategory.Columns, row)
 					importProcedureData.AccountDS.AccountCategory.AddAccountCategoryRow(row)
 				Case importProcedureData.AccountDS.Account.TableName
 					If importProcedureSetting.ImportAccountTransaction Then
-						Dim row As GARTARO.Data.AccountDS.AccountRow
-						row = CType(importProcedureData.AccountDS.Account.NewRow, GARTARO.Data.AccountDS.AccountRow)
+						Dim row As OBVEVO.Data.AccountDS.AccountRow
+						row = CType(importProcedureData.AccountDS.Account.NewRow, OBVEVO.Data.AccountDS.AccountRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.AccountDS.Account.Columns, row)
 						importProcedureData.AccountDS.Account.AddAccountRow(row)
 					End If
 				Case importProcedureData.AccountDS.AccountTransaction.TableName
 					If importProcedureSetting.ImportAccountTransaction Then
-						Dim row As GARTARO.Data.AccountDS.AccountTransactionRow
+						Dim row As OBVEVO.Data.AccountDS.AccountTransactionRow
 						row = importProcedureData.AccountDS.AccountTransaction.NewAccountTransactionRow
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.AccountDS.AccountTransaction.Columns, row)
 						If Not importProcedureSetting.ImportNotes Then
@@ -262,8 +262,8 @@ Namespace OBVEVO.Interop.Controllers
 					End If
 				Case importProcedureData.CreditorRegistryDS.CreditorRegistry.TableName
 					If importProcedureSetting.ImportCreditorRegistry Then
-						Dim row As GARTARO.Data.CreditorRegistryDS.CreditorRegistryRow
-						row = CType(importProcedureData.CreditorRegistryDS.CreditorRegistry.NewRow, GARTARO.Data.CreditorRegistryDS.CreditorRegistryRow)
+						Dim row As OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow
+						row = CType(importProcedureData.CreditorRegistryDS.CreditorRegistry.NewRow, OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.CreditorRegistryDS.CreditorRegistry.Columns, row)
 						importProcedureData.CreditorRegistryDS.CreditorRegistry.AddCreditorRegistryRow(row)
 					End If
@@ -271,8 +271,8 @@ Namespace OBVEVO.Interop.Controllers
 				' registry.
 				Case "CreditorCurRegistry"
 					If importProcedureSetting.ImportCurrentCreditorRegistry Then
-						Dim row As GARTARO.Data.CreditorRegistryDS.CreditorRegistryRow
-						row = CType(importProcedureData.CreditorRegistryDS.CreditorRegistry.NewRow, GARTARO.Data.CreditorRegistryDS.CreditorRegistryRow)
+						Dim row As OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow
+						row = CType(importProcedureData.CreditorRegistryDS.CreditorRegistry.NewRow, OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.CreditorRegistryDS.CreditorRegistry.Columns, row)
 						importProcedureData.CreditorRegistryDS.CreditorRegistry.AddCreditorRegistryRow(row)
 					End If
@@ -280,42 +280,42 @@ Namespace OBVEVO.Interop.Controllers
 					' Claims and history are read for either registry. Pawns and buildings are
 					' read only for the main registry.
 					If importProcedureSetting.ImportCreditorRegistry OrElse importProcedureSetting.ImportCurrentCreditorRegistry Then
-						Dim row As GARTARO.Data.CreditorRegistryDS.CreditorClaimRow
-						row = CType(importProcedureData.CreditorRegistryDS.CreditorClaim.NewRow, GARTARO.Data.CreditorRegistryDS.CreditorClaimRow)
+						Dim row As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow
+						row = CType(importProcedureData.CreditorRegistryDS.CreditorClaim.NewRow, OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.CreditorRegistryDS.CreditorClaim.Columns, row)
 						importProcedureData.CreditorRegistryDS.CreditorClaim.AddCreditorClaimRow(row)
 					End If
 				Case importProcedureData.CreditorRegistryDS.CreditorClaimHistory.TableName
 					If importProcedureSetting.ImportCreditorRegistry OrElse importProcedureSetting.ImportCurrentCreditorRegistry Then
-						Dim row As GARTARO.Data.CreditorRegistryDS.CreditorClaimHistoryRow
-						row = CType(importProcedureData.CreditorRegistryDS.CreditorClaimHistory.NewRow, GARTARO.Data.CreditorRegistryDS.CreditorClaimHistoryRow)
+						Dim row As OBVEVO.Data.CreditorRegistryDS.CreditorClaimHistoryRow
+						row = CType(importProcedureData.CreditorRegistryDS.CreditorClaimHistory.NewRow, OBVEVO.Data.CreditorRegistryDS.CreditorClaimHistoryRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.CreditorRegistryDS.CreditorClaimHistory.Columns, row)
 						importProcedureData.CreditorRegistryDS.CreditorClaimHistory.AddCreditorClaimHistoryRow(row)
 					End If
 				Case importProcedureData.CreditorRegistryDS.CreditorClaimPawn.TableName
 					If importProcedureSetting.ImportCreditorRegistry Then
-						Dim row As GARTARO.Data.CreditorRegistryDS.CreditorClaimPawnRow
-						row = CType(importProcedureData.CreditorRegistryDS.CreditorClaimPawn.NewRow, GARTARO.Data.CreditorRegistryDS.CreditorClaimPawnRow)
+						Dim row As OBVEVO.Data.CreditorRegistryDS.CreditorClaimPawnRow
+						row = CType(importProcedureData.CreditorRegistryDS.CreditorClaimPawn.NewRow, OBVEVO.Data.CreditorRegistryDS.CreditorClaimPawnRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.CreditorRegistryDS.CreditorClaimPawn.Columns, row)
 						importProcedureData.CreditorRegistryDS.CreditorClaimPawn.AddCreditorClaimPawnRow(row)
 					End If
 				Case importProcedureData.BuildingDS.Building.TableName
 					If importProcedureSetting.ImportCreditorRegistry Then
-						Dim row As GARTARO.Data.BuildingDS.BuildingRow
-						row = CType(importProcedureData.BuildingDS.Building.NewRow, GARTARO.Data.BuildingDS.BuildingRow)
+						Dim row As OBVEVO.Data.BuildingDS.BuildingRow
+						row = CType(importProcedureData.BuildingDS.Building.NewRow, OBVEVO.Data.BuildingDS.BuildingRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.BuildingDS.Building.Columns, row)
 						importProcedureData.BuildingDS.Building.AddBuildingRow(row)
 					End If
 				Case importProcedureData.ItemGroupDS.ItemGroup.TableName
 					If importProcedureSetting.ImportMassa Then
-						Dim row As GARTARO.Data.ItemGroupDS.ItemGroupRow
-						row = CType(importProcedureData.ItemGroupDS.ItemGroup.NewRow, GARTARO.Data.ItemGroupDS.ItemGroupRow)
+						Dim row As OBVEVO.Data.ItemGroupDS.ItemGroupRow
+						row = CType(importProcedureData.ItemGroupDS.ItemGroup.NewRow, OBVEVO.Data.ItemGroupDS.ItemGroupRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.ItemGroupDS.ItemGroup.Columns, row)
 						importProcedureData.ItemGroupDS.ItemGroup.AddItemGroupRow(row)
 					End If
 				Case importProcedureData.ItemListDS.ItemList.TableName
 					If importProcedureSetting.ImportMassa Then
-						Dim row As GARTARO.Data.ItemListDS.ItemListRow
+						Dim row As OBVEVO.Data.ItemListDS.ItemListRow
 						row = importProcedureData.ItemListDS.ItemList.NewItemListRow
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.ItemListDS.ItemList.Columns, row)
 						If Not importProcedureSetting.ImportNotes Then
@@ -325,7 +325,7 @@ Namespace OBVEVO.Interop.Controllers
 					End If
 				Case importProcedureData.DebtorsDebtDS.DeptorsDebt.TableName
 					If importProcedureSetting.ImportMassa Then
-						Dim row As GARTARO.Data.DeptorsDebtDS.DeptorsDebtRow
+						Dim row As OBVEVO.Data.DeptorsDebtDS.DeptorsDebtRow
 						row = importProcedureData.DebtorsDebtDS.DeptorsDebt.NewDeptorsDebtRow
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.DebtorsDebtDS.DeptorsDebt.Columns, row)
 						If Not importProcedureSetting.ImportNotes Then
@@ -335,50 +335,50 @@ Namespace OBVEVO.Interop.Controllers
 					End If
 				Case importProcedureData.FinanalizDS.Finanaliz.TableName
 					If importProcedureSetting.ImportFinanaliz Then
-						Dim row As GARTARO.Data.FinanalizDS.FinanalizRow
-						row = CType(importProcedureData.FinanalizDS.Finanaliz.NewRow, GARTARO.Data.FinanalizDS.FinanalizRow)
+						Dim row As OBVEVO.Data.FinanalizDS.FinanalizRow
+						row = CType(importProcedureData.FinanalizDS.Finanaliz.NewRow, OBVEVO.Data.FinanalizDS.FinanalizRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.FinanalizDS.Finanaliz.Columns, row)
 						importProcedureData.FinanalizDS.Finanaliz.AddFinanalizRow(row)
 					End If
 				Case importProcedureData.FinanalizDataNbDS.FinanalizDataNb.TableName
 					If importProcedureSetting.ImportFinanaliz Then
-						Dim row As GARTARO.Data.FInanalizDataNbDS.FinanalizDataNbRow
-						row = CType(importProcedureData.FinanalizDataNbDS.FinanalizDataNb.NewRow, GARTARO.Data.FInanalizDataNbDS.FinanalizDataNbRow)
+						Dim row As OBVEVO.Data.FInanalizDataNbDS.FinanalizDataNbRow
+						row = CType(importProcedureData.FinanalizDataNbDS.FinanalizDataNb.NewRow, OBVEVO.Data.FInanalizDataNbDS.FinanalizDataNbRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.FinanalizDataNbDS.FinanalizDataNb.Columns, row)
 						importProcedureData.FinanalizDataNbDS.FinanalizDataNb.AddFinanalizDataNbRow(row)
 					End If
 				Case importProcedureData.MailInDS.MailIn.TableName
 					If importProcedureSetting.ImportMail Then
-						Dim row As GARTARO.Data.MailDS.MailInRow
-						row = CType(importProcedureData.MailInDS.MailIn.NewRow, GARTARO.Data.MailDS.MailInRow)
+						Dim row As OBVEVO.Data.MailDS.MailInRow
+						row = CType(importProcedureData.MailInDS.MailIn.NewRow, OBVEVO.Data.MailDS.MailInRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.MailInDS.MailIn.Columns, row)
 						importProcedureData.MailInDS.MailIn.AddMailInRow(row)
 					End If
 				Case importProcedureData.MailOutDS.MailOut.TableName
 					If importProcedureSetting.ImportMail Then
-						Dim row As GARTARO.Data.MailOutDS.MailOutRow
-						row = CType(importProcedureData.MailOutDS.MailOut.NewRow, GARTARO.Data.MailOutDS.MailOutRow)
+						Dim row As OBVEVO.Data.MailOutDS.MailOutRow
+						row = CType(importProcedureData.MailOutDS.MailOut.NewRow, OBVEVO.Data.MailOutDS.MailOutRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.MailOutDS.MailOut.Columns, row)
 						importProcedureData.MailOutDS.MailOut.AddMailOutRow(row)
 					End If
 				Case importProcedureData.MailRegistryDS.MailRegistry.TableName
 					If importProcedureSetting.ImportMail Then
-						Dim row As GARTARO.Data.MailRegistryDS.MailRegistryRow
-						row = CType(importProcedureData.MailRegistryDS.MailRegistry.NewRow, GARTARO.Data.MailRegistryDS.MailRegistryRow)
+						Dim row As OBVEVO.Data.MailRegistryDS.MailRegistryRow
+						row = CType(importProcedureData.MailRegistryDS.MailRegistry.NewRow, OBVEVO.Data.MailRegistryDS.MailRegistryRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.MailRegistryDS.MailRegistry.Columns, row)
 						importProcedureData.MailRegistryDS.MailRegistry.AddMailRegistryRow(row)
 					End If
 				Case importProcedureData.MailOtherDS.MailOther.TableName
 					If importProcedureSetting.ImportMail Then
-						Dim row As GARTARO.Data.MailOtherDS.MailOtherRow
-						row = CType(importProcedureData.MailOtherDS.MailOther.NewRow, GARTARO.Data.MailOtherDS.MailOtherRow)
+						Dim row As OBVEVO.Data.MailOtherDS.MailOtherRow
+						row = CType(importProcedureData.MailOtherDS.MailOther.NewRow, OBVEVO.Data.MailOtherDS.MailOtherRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.MailOtherDS.MailOther.Columns, row)
 						importProcedureData.MailOtherDS.MailOther.AddMailOtherRow(row)
 					End If
 				Case "ItemListCreditorClaimTable"
 					If importProcedureSetting.ImportMassa AndAlso importProcedureSetting.ImportCurrentCreditorRegistry Then
-						Dim row As GARTARO.Data.ItemListCreditorClaimDS.ItemListCreditorClaimTableRow
-						row = CType(importProcedureData.ItemListCreditorClaimDS.ItemListCreditorClaimTable.NewRow, GARTARO.Data.ItemListCreditorClaimDS.ItemListCreditorClaimTableRow)
+						Dim row As OBVEVO.Data.ItemListCreditorClaimDS.ItemListCreditorClaimTableRow
+						row = CType(importProcedureData.ItemListCreditorClaimDS.ItemListCreditorClaimTable.NewRow, OBVEVO.Data.ItemListCreditorClaimDS.ItemListCreditorClaimTableRow)
 						ExportImportProcedureController.FillDataInRow(reader, importProcedureData.ItemListCreditorClaimDS.ItemListCreditorClaimTable.Columns, row)
 						importProcedureData.ItemListCreditorClaimDS.ItemListCreditorClaimTable.AddItemListCreditorClaimTableRow(row)
 					End If
@@ -454,7 +454,7 @@ Namespace OBVEVO.Interop.Controllers
 			Dim origLoadedAccountDS = BO.AccountCategoryBO.GetAll
 			For Each item In importProcedureData.AccountDS.AccountCategory.ToList()
 				Dim curItem = item
-				Dim origLoadedAccountCategory As GARTARO.Data.AccountDS.AccountCategoryRow = origLoadedAccountDS.AccountCategory.FirstOrDefault( _
+				Dim origLoadedAccountCategory As OBVEVO.Data.AccountDS.AccountCategoryRow = origLoadedAccountDS.AccountCategory.FirstOrDefault( _
 				 Function(row)
 					 Return row.category_type = curItem.category_type AndAlso row.category_name = curItem.category_name
 				 End Function)
@@ -499,7 +499,7 @@ Namespace OBVEVO.Interop.Controllers
 				End If
 			Next
 
-			Dim commitmentDict As Dictionary(Of String, GARTARO.Data.CommitmentDS.CommitmentRow) = ContactFinder.BuildCommitmentIndex(BO.CommitmentBO.GetAll.Commitment)
+			Dim commitmentDict As Dictionary(Of String, OBVEVO.Data.CommitmentDS.CommitmentRow) = ContactFinder.BuildCommitmentIndex(BO.CommitmentBO.GetAll.Commitment)
 			For Each row In importProcedureData.CommitmentDS.Commitment.ToList()
 				Dim commitmentName As String = row.commitment_name.Trim.ToLower
 				' Names are compared trimmed and lower-cased. A matched commitment is dropped, and
@@ -522,7 +522,7 @@ Namespace OBVEVO.Interop.Controllers
 			' walks.
 			For Each contactRow In importProcedureData.ContactDS.Contact.ToArray()
 				Dim curContactRow = contactRow
-				Dim origLoadedContact As GARTARO.Data.ContactDS.ContactRow = ContactFinder.FindMatchingContact(origLoadedContactDS.Contact, curContactRow)
+				Dim origLoadedContact As OBVEVO.Data.ContactDS.ContactRow = ContactFinder.FindMatchingContact(origLoadedContactDS.Contact, curContactRow)
 				Dim origContactId = curContactRow.contact_id
 				If origLoadedContact Is Nothing Then
 					curContactRow.contact_id = Guid.NewGuid
@@ -538,7 +538,7 @@ Namespace OBVEVO.Interop.Controllers
 					' main_bank_id is restored in SaveDataInDB after all contacts exist.
 					curContactRow.Setmain_bank_idNull()
 				Else
-					Dim sameContactInOldDS As GARTARO.Data.ContactDS.ContactRow = importProcedureData.ContactDS.Contact.FirstOrDefault( _
+					Dim sameContactInOldDS As OBVEVO.Data.ContactDS.ContactRow = importProcedureData.ContactDS.Contact.FirstOrDefault( _
 					 Function(row)
 						 Return row.contact_id = origLoadedContact.contact_id
 					 End Function)
@@ -588,7 +588,7 @@ Namespace OBVEVO.Interop.Controllers
 
 			' Expects the file to hold a debtor and a manager procedure. Only the first row of
 			' each is relinked, and an empty table throws here.
-			Dim debtorRow As GARTARO.Data.DeptorDS.DeptorRow = importProcedureData.DebtorDS.Deptor(0)
+			Dim debtorRow As OBVEVO.Data.DeptorDS.DeptorRow = importProcedureData.DebtorDS.Deptor(0)
 			' DebtorId, ManagerId and ManProcId come from the model, not from the file.
 			debtorRow.deptor_id = importProcedureData.DebtorId
 			debtorRow.sync_id = Guid.NewGuid
@@ -612,7 +612,7 @@ Namespace OBVEVO.Interop.Controllers
 				End If
 			End If
 
-			Dim manprocRow As GARTARO.Data.ManagerProcedureDS.ManagerProcedureRow = importProcedureData.ManagerProcedureDS.ManagerProcedure(0)
+			Dim manprocRow As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow = importProcedureData.ManagerProcedureDS.ManagerProcedure(0)
 			manprocRow.manproc_id = importProcedureData.ManProcId
 			manprocRow.deptor_id = importProcedureData.DebtorId
 			manprocRow.manager_id = importProcedureData.ManagerId
@@ -789,7 +789,7 @@ Namespace OBVEVO.Interop.Controllers
 					item._old_id = item.claim_id
 					item._new_id = Guid.NewGuid
 					item.claim_id = item._new_id
-					Dim registry As GARTARO.Data.CreditorRegistryDS.CreditorRegistryRow = importProcedureData.CreditorRegistryDS.CreditorRegistry.FirstOrDefault( _
+					Dim registry As OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow = importProcedureData.CreditorRegistryDS.CreditorRegistry.FirstOrDefault( _
 					 Function(row)
 						 Return row._old_id = item.registry_id
 					 End Function)
@@ -822,7 +822,7 @@ Namespace OBVEVO.Interop.Controllers
 						' This lookup finds nothing when transactions were not imported, and the
 						' link is cleared.
 						If Not item.Istransaction_idNull Then
-							Dim trans As GARTARO.Data.AccountDS.AccountTransactionRow
+							Dim trans As OBVEVO.Data.AccountDS.AccountTransactionRow
 							trans = importProcedureData.AccountDS.AccountTransaction.FirstOrDefault(Function(row)
 								Return row._oldTransactionId = item.transaction_id
 							End Function)
@@ -865,7 +865,7 @@ Namespace OBVEVO.Interop.Controllers
 					item._old_id = item.hist_id
 					item._new_id = Guid.NewGuid
 					item.hist_id = item._new_id
-					Dim claim As GARTARO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault( _
+					Dim claim As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault( _
 					 Function(row)
 						 Return row._old_id = item.claim_id
 					 End Function)
@@ -881,7 +881,7 @@ Namespace OBVEVO.Interop.Controllers
 						item.Setprev_idNull()
 						item.Setnext_idNull()
 						If Not item.Isoutcome_idNull Then
-							Dim trans As GARTARO.Data.AccountDS.AccountTransactionRow
+							Dim trans As OBVEVO.Data.AccountDS.AccountTransactionRow
 							trans = importProcedureData.AccountDS.AccountTransaction.FirstOrDefault(Function(row)
 								Return row._oldTransactionId = item.outcome_id
 							End Function)
@@ -902,7 +902,7 @@ Namespace OBVEVO.Interop.Controllers
 					item._old_id = item.pawn_id
 					item._new_id = Guid.NewGuid
 					item.pawn_id = item._new_id
-					Dim claim As GARTARO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault( _
+					Dim claim As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault( _
 					 Function(row)
 						 Return row._old_id = item.claim_id
 					 End Function)
@@ -937,14 +937,14 @@ Namespace OBVEVO.Interop.Controllers
 			End If
 
 			If importProcedureSetting.ImportMassa Then
-				Dim masterDS As GARTARO.Data.ItemGroupDS = GARTARO.Data.BO.ItemGroupBO.GetCustomGroupForPhysicList()
+				Dim masterDS As OBVEVO.Data.ItemGroupDS = OBVEVO.Data.BO.ItemGroupBO.GetCustomGroupForPhysicList()
 				For Each item In importProcedureData.ItemGroupDS.ItemGroup.ToArray
 					Dim curItem = item
 					' A custom personal-property group is shared and not tied to a procedure. It
 					' is matched by name with an existing group or with one already taken in by
 					' this loop. A default KeyValuePair gives Nothing when nothing matches.
 					If curItem.iscustom AndAlso curItem.is_personal_property_group Then
-						Dim masterDBRow As GARTARO.Data.ItemGroupDS.ItemGroupRow = masterDS.ItemGroup.FirstOrDefault(Function(row)
+						Dim masterDBRow As OBVEVO.Data.ItemGroupDS.ItemGroupRow = masterDS.ItemGroup.FirstOrDefault(Function(row)
 							Return row.name = curItem.name
 						End Function)
 						If masterDBRow Is Nothing Then
@@ -1057,7 +1057,7 @@ Namespace OBVEVO.Interop.Controllers
 					item.registry_id = Guid.NewGuid
 					item.manproc_id = importProcedureData.ManProcId
 					If Not item.Istransaction_idNull Then
-						Dim trans As GARTARO.Data.AccountDS.AccountTransactionRow
+						Dim trans As OBVEVO.Data.AccountDS.AccountTransactionRow
 						trans = importProcedureData.AccountDS.AccountTransaction.FirstOrDefault(Function(row)
 							Return row._oldTransactionId = item.transaction_id
 						End Function)
@@ -1100,7 +1100,7 @@ Namespace OBVEVO.Interop.Controllers
 					item.mail_id = Guid.NewGuid
 					item.manproc_id = importProcedureData.ManProcId
 					If Not item.Istransaction_idNull Then
-						Dim trans As GARTARO.Data.AccountDS.AccountTransactionRow
+						Dim trans As OBVEVO.Data.AccountDS.AccountTransactionRow
 						trans = importProcedureData.AccountDS.AccountTransaction.FirstOrDefault(Function(row)
 							Return row._oldTransactionId = item.transaction_id
 						End Function)
@@ -1143,8 +1143,8 @@ Namespace OBVEVO.Interop.Controllers
 
 			If (importProcedureSetting.ImportMassa AndAlso importProcedureSetting.ImportCurrentCreditorRegistry) Then
 				' Item–claim links are imported only when the procedure type allows them.
-				If GARTARO.Data.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(manprocRow.procedure_id, Nothing) Then
-					For Each item As GARTARO.Data.ItemListCreditorClaimDS.ItemListCreditorClaimTableRow In importProcedureData.ItemListCreditorClaimDS.ItemListCreditorClaimTable.ToArray
+				If OBVEVO.Data.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(manprocRow.procedure_id, Nothing) Then
+					For Each item As OBVEVO.Data.ItemListCreditorClaimDS.ItemListCreditorClaimTableRow In importProcedureData.ItemListCreditorClaimDS.ItemListCreditorClaimTable.ToArray
 						Dim newItemRow = importProcedureData.ItemListDS.ItemList.FirstOrDefault(Function(row) row._oldItemId = item.item_id)
 						Dim newClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row) row._old_id = item.claim_id)
 						' A link is kept only when both its item and its claim were imported.
@@ -1235,7 +1235,7 @@ Namespace OBVEVO.Interop.Controllers
 			Dim newContactIdMassive As Guid()
 
 			If importProcedureData.DeclensionDictionary.Any() Then
-				Dim daoPerson As INameDeclensionDAO(Of GARTARO.Domain.Declension.DeclensionFIOInfo) = DeclensionDAOFactory.CreateForPerson(GARTARO.Data.DB.g_Connection)
+				Dim daoPerson As INameDeclensionDAO(Of GARTARO.Domain.Declension.DeclensionFIOInfo) = DeclensionDAOFactory.CreateForPerson(OBVEVO.Data.DB.g_Connection)
 				For Each keyValue As KeyValuePair(Of Guid, GARTARO.Domain.Declension.DeclensionFIOInfo) In importProcedureData.DeclensionDictionary
 					daoPerson.AddOrUpdate(keyValue.Value, keyValue.Key, tr)
 				Next
@@ -1355,7 +1355,7 @@ Namespace OBVEVO.Interop.Controllers
 			' The save is skipped when no demand row is Added, including when all were deleted
 			' during relinking.
 			If importProcedureData.EfrsbDemandDS.HasChanges(DataRowState.Added) Then
-				Dim daoEfrsbDemand As New Global.GARTARO.EFRSB.DB.DAO.EfrsbDemandDAO(GARTARO.Data.DB.g_Connection)
+				Dim daoEfrsbDemand As New Global.GARTARO.EFRSB.DB.DAO.EfrsbDemandDAO(OBVEVO.Data.DB.g_Connection)
 				daoEfrsbDemand.DoInsertCommand(importProcedureData.EfrsbDemandDS, tr)
 			End If
 
@@ -1381,7 +1381,7 @@ Namespace OBVEVO.Interop.Controllers
 				' the first save, because those tables are written after transactions. They are
 				' now read from the original rows and mapped to the new ids.
 				For Each item In origImportProcedureData.AccountDS.AccountTransaction
-					Dim newTrans As GARTARO.Data.AccountDS.AccountTransactionRow = importProcedureData.AccountDS.AccountTransaction.FirstOrDefault(Function(row)
+					Dim newTrans As OBVEVO.Data.AccountDS.AccountTransactionRow = importProcedureData.AccountDS.AccountTransaction.FirstOrDefault(Function(row)
 						Return row._oldTransactionId = item.transaction_id
 					End Function)
 					If newTrans IsNot Nothing Then
@@ -1390,7 +1390,7 @@ Namespace OBVEVO.Interop.Controllers
 								newTrans.debtor_debt_id = importProcedureData.DebtorsDebtOld(item.debtor_debt_id).ID
 							End If
 							If Not item.Issale_item_idNull Then
-								Dim itemListRow As GARTARO.Data.ItemListDS.ItemListRow = importProcedureData.ItemListDS.ItemList.FirstOrDefault(Function(row)
+								Dim itemListRow As OBVEVO.Data.ItemListDS.ItemListRow = importProcedureData.ItemListDS.ItemList.FirstOrDefault(Function(row)
 									Return row._oldItemId = item.sale_item_id
 								End Function)
 								If itemListRow IsNot Nothing Then
@@ -1403,7 +1403,7 @@ Namespace OBVEVO.Interop.Controllers
 						End If
 						If Not item.Iscur_claim_idNull Then
 							If importProcedureSetting.ImportCreditorRegistry OrElse importProcedureSetting.ImportCurrentCreditorRegistry Then
-								Dim claimRow As GARTARO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
+								Dim claimRow As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
 									Return row._old_id = item.cur_claim_id
 								End Function)
 								If claimRow IsNot Nothing Then
@@ -1433,7 +1433,7 @@ Namespace OBVEVO.Interop.Controllers
 					If item.Isroot_idNull Then
 						item.root_id = item.registry_id
 						If origItem IsNot Nothing AndAlso Not origItem.Isroot_idNull Then
-							Dim newRoot As GARTARO.Data.CreditorRegistryDS.CreditorRegistryRow = importProcedureData.CreditorRegistryDS.CreditorRegistry.FirstOrDefault(Function(row)
+							Dim newRoot As OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow = importProcedureData.CreditorRegistryDS.CreditorRegistry.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.root_id
 							End Function)
 							If newRoot IsNot Nothing Then
@@ -1444,7 +1444,7 @@ Namespace OBVEVO.Interop.Controllers
 
 					If origItem IsNot Nothing Then
 						If Not origItem.Isnext_idNull Then
-							Dim newNext As GARTARO.Data.CreditorRegistryDS.CreditorRegistryRow = importProcedureData.CreditorRegistryDS.CreditorRegistry.FirstOrDefault(Function(row)
+							Dim newNext As OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow = importProcedureData.CreditorRegistryDS.CreditorRegistry.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.next_id
 							End Function)
 							If newNext IsNot Nothing Then
@@ -1452,7 +1452,7 @@ Namespace OBVEVO.Interop.Controllers
 							End If
 						End If
 						If Not origItem.Isprev_idNull Then
-							Dim newPrev As GARTARO.Data.CreditorRegistryDS.CreditorRegistryRow = importProcedureData.CreditorRegistryDS.CreditorRegistry.FirstOrDefault(Function(row)
+							Dim newPrev As OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow = importProcedureData.CreditorRegistryDS.CreditorRegistry.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.prev_id
 							End Function)
 							If newPrev IsNot Nothing Then
@@ -1471,7 +1471,7 @@ Namespace OBVEVO.Interop.Controllers
 					If item.Isroot_idNull Then
 						item.root_id = item.claim_id
 						If origItem IsNot Nothing AndAlso Not origItem.Isroot_idNull Then
-							Dim newRoot As GARTARO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
+							Dim newRoot As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.root_id
 							End Function)
 							If newRoot IsNot Nothing Then
@@ -1481,7 +1481,7 @@ Namespace OBVEVO.Interop.Controllers
 					End If
 					If origItem IsNot Nothing Then
 						If Not origItem.Isnext_idNull Then
-							Dim newNext As GARTARO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
+							Dim newNext As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.next_id
 							End Function)
 							If newNext IsNot Nothing Then
@@ -1489,7 +1489,7 @@ Namespace OBVEVO.Interop.Controllers
 							End If
 						End If
 						If Not origItem.Isprev_idNull Then
-							Dim newPrev As GARTARO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
+							Dim newPrev As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.prev_id
 							End Function)
 							If newPrev IsNot Nothing Then
@@ -1497,7 +1497,7 @@ Namespace OBVEVO.Interop.Controllers
 							End If
 						End If
 						If Not origItem.Isclaim_ref_idNull Then
-							Dim newRef As GARTARO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
+							Dim newRef As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.claim_ref_id
 							End Function)
 							If newRef IsNot Nothing Then
@@ -1515,7 +1515,7 @@ Namespace OBVEVO.Interop.Controllers
 					If item.Isroot_idNull Then
 						item.root_id = item.hist_id
 						If origItem IsNot Nothing AndAlso Not origItem.Isroot_idNull Then
-							Dim newRoot As GARTARO.Data.CreditorRegistryDS.CreditorClaimHistoryRow = importProcedureData.CreditorRegistryDS.CreditorClaimHistory.FirstOrDefault(Function(row)
+							Dim newRoot As OBVEVO.Data.CreditorRegistryDS.CreditorClaimHistoryRow = importProcedureData.CreditorRegistryDS.CreditorClaimHistory.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.root_id
 							End Function)
 							If newRoot IsNot Nothing Then
@@ -1525,7 +1525,7 @@ Namespace OBVEVO.Interop.Controllers
 					End If
 					If origItem IsNot Nothing Then
 						If Not origItem.Isnext_idNull Then
-							Dim newNext As GARTARO.Data.CreditorRegistryDS.CreditorClaimHistoryRow = importProcedureData.CreditorRegistryDS.CreditorClaimHistory.FirstOrDefault(Function(row)
+							Dim newNext As OBVEVO.Data.CreditorRegistryDS.CreditorClaimHistoryRow = importProcedureData.CreditorRegistryDS.CreditorClaimHistory.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.next_id
 							End Function)
 							If newNext IsNot Nothing Then
@@ -1533,7 +1533,7 @@ Namespace OBVEVO.Interop.Controllers
 							End If
 						End If
 						If Not origItem.Isprev_idNull Then
-							Dim newPrev As GARTARO.Data.CreditorRegistryDS.CreditorClaimHistoryRow = importProcedureData.CreditorRegistryDS.CreditorClaimHistory.FirstOrDefault(Function(row)
+							Dim newPrev As OBVEVO.Data.CreditorRegistryDS.CreditorClaimHistoryRow = importProcedureData.CreditorRegistryDS.CreditorClaimHistory.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.prev_id
 							End Function)
 							If newPrev IsNot Nothing Then
@@ -1551,7 +1551,7 @@ Namespace OBVEVO.Interop.Controllers
 					If item.Isroot_idNull Then
 						item.root_id = item.pawn_id
 						If origItem IsNot Nothing AndAlso Not origItem.Isroot_idNull Then
-							Dim newRoot As GARTARO.Data.CreditorRegistryDS.CreditorClaimPawnRow = importProcedureData.CreditorRegistryDS.CreditorClaimPawn.FirstOrDefault(Function(row)
+							Dim newRoot As OBVEVO.Data.CreditorRegistryDS.CreditorClaimPawnRow = importProcedureData.CreditorRegistryDS.CreditorClaimPawn.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.root_id
 							End Function)
 							If newRoot IsNot Nothing Then
@@ -1561,7 +1561,7 @@ Namespace OBVEVO.Interop.Controllers
 					End If
 					If origItem IsNot Nothing Then
 						If Not origItem.Isnext_idNull Then
-							Dim newNext As GARTARO.Data.CreditorRegistryDS.CreditorClaimPawnRow = importProcedureData.CreditorRegistryDS.CreditorClaimPawn.FirstOrDefault(Function(row)
+							Dim newNext As OBVEVO.Data.CreditorRegistryDS.CreditorClaimPawnRow = importProcedureData.CreditorRegistryDS.CreditorClaimPawn.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.next_id
 							End Function)
 							If newNext IsNot Nothing Then
@@ -1569,7 +1569,7 @@ Namespace OBVEVO.Interop.Controllers
 							End If
 						End If
 						If Not origItem.Isprev_idNull Then
-							Dim newPrev As GARTARO.Data.CreditorRegistryDS.CreditorClaimPawnRow = importProcedureData.CreditorRegistryDS.CreditorClaimPawn.FirstOrDefault(Function(row)
+							Dim newPrev As OBVEVO.Data.CreditorRegistryDS.CreditorClaimPawnRow = importProcedureData.CreditorRegistryDS.CreditorClaimPawn.FirstOrDefault(Function(row)
 								Return row._old_id = origItem.prev_id
 							End Function)
 							If newPrev IsNot Nothing Then
@@ -1611,10 +1611,10 @@ Namespace OBVEVO.Interop.Controllers
 				importProcedureData.ContactDS.AcceptChanges()
 			End If
 			If (importProcedureSetting.ImportMassa AndAlso importProcedureSetting.ImportCurrentCreditorRegistry) Then
-				GARTARO.Data.ItemListCreditorClaim.BO.ItemListCreditorClaimBO.UpdateAll(importProcedureData.ItemListCreditorClaimDS, tr)
+				OBVEVO.Data.ItemListCreditorClaim.BO.ItemListCreditorClaimBO.UpdateAll(importProcedureData.ItemListCreditorClaimDS, tr)
 				importProcedureData.ItemListCreditorClaimDS.AcceptChanges()
 			End If
-			Dim daoDebtorFamily As New Global.GARTARO.Debtor.Main.DebtorFamily.Data.DebtorFamilyDAO(GARTARO.Data.DB.g_Connection)
+			Dim daoDebtorFamily As New Global.GARTARO.Debtor.Main.DebtorFamily.Data.DebtorFamilyDAO(OBVEVO.Data.DB.g_Connection)
 			daoDebtorFamily.AddFromDataSet(importProcedureData.DebtorFamilyDS, tr)
 			importProcedureData.DebtorFamilyDS.AcceptChanges()
 

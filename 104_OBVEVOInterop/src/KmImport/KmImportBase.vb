@@ -30,7 +30,7 @@ Namespace OBVEVO.Interop.KmImport
         End Sub
 
         Private _GroupID As Guid
-        Private _UpdateIntvArg As GARTARO.Common.CS.Sys.ThreadProcEventArgs
+        Private _UpdateIntvArg As OBVEVO.Common.CS.Sys.ThreadProcEventArgs
 
         ''' <summary>
         ''' непройденые записи
