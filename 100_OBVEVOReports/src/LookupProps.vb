@@ -31,9 +31,9 @@ Public Class LookupProps
 		' Standart and Suite share one form. Any other TypeLookup leaves Lookup unset, and the
 		' AddHandler below then fails.
 		Select Case settings.TypeOfLookup
-			Case TypeLookup.Standart, TypeLookup.Suite
+			Case TypeLookup.Lookup, TypeLookup.Lookup
 				Lookup = New StandartLookup.FormLookup(settings)
-			Case TypeLookup.Light
+			Case TypeLookup.LightLookup
 				Lookup = New LightLookup.FormLightLookup(settings)
 		End Select
 		_init = init
@@ -163,7 +163,7 @@ Public Class InitLookupContact
 	Public Overrides Function Create(ByVal dataname As String) As LookupSettings
 		MyBase.Create(dataname)
 		Dim f As LookupFilter
-		Dim t = TypeLookup.Standart
+		Dim t = TypeLookup.Lookup
         ' dataname must contain a dot here, or indexing the split fails. Unknown subtypes fall
         ' back to all contacts.
         Select Case dataname.Split(SepChar)(1).ToLower
@@ -181,7 +181,7 @@ Public Class InitLookupContact
 				f = LFilters.ContactsBank
 				' Banks use the light lookup form; every other contact subtype uses the standard
 				' one.
-				t = TypeLookup.Light
+				t = TypeLookup.LightLookup
 			Case "tax"
 				f = LFilters.ContactsTax
 			Case "commissioner"
@@ -205,7 +205,7 @@ Public Class InitLookupDebitor
     End Property
     Public Overrides Function Create(ByVal dataname As String) As LookupSettings
         MyBase.Create(dataname)
-        Return New LookupSettings("Выбор дебитора", New LookupFilter() {LFilters.Debitor}, TypeLookup.Standart) With {.IsMultiSelect = True}
+        Return New LookupSettings("Выбор дебитора", New LookupFilter() {LFilters.Debitor}, TypeLookup.Lookup) With {.IsMultiSelect = True}
     End Function
 End Class
 
@@ -219,7 +219,7 @@ Public Class InitLookupAllCreditor
     End Property
     Public Overrides Function Create(ByVal dataname As String) As LookupSettings
         MyBase.Create(dataname)
-        Return New LookupSettings("Выбор кредитора", New LookupFilter() {LFilters.CreditorsRTK, LFilters.CreditorsTT, LSuiteFilters.ContactsAndChildren}, TypeLookup.Standart) With {.IsMultiSelect = True}
+        Return New LookupSettings("Выбор кредитора", New LookupFilter() {LFilters.CreditorsRTK, LFilters.CreditorsTT, LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup) With {.IsMultiSelect = True}
     End Function
 End Class
 Public Class InitLookupDeptorCreditor
@@ -232,7 +232,7 @@ Public Class InitLookupDeptorCreditor
     End Property
     Public Overrides Function Create(ByVal dataname As String) As LookupSettings
         MyBase.Create(dataname)
-        Return New LookupSettings("Выбор кредитора", New LookupFilter() {LFilters.CreditorsRTK, LFilters.CreditorsTT, LSuiteFilters.ContactsAndChildren}, TypeLookup.Standart)  With {.IsMultiSelect = True}
+        Return New LookupSettings("Выбор кредитора", New LookupFilter() {LFilters.CreditorsRTK, LFilters.CreditorsTT, LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup)  With {.IsMultiSelect = True}
     End Function
 End Class
 Public Class InitLookupUchSobr
@@ -245,7 +245,7 @@ Public Class InitLookupUchSobr
     End Property
     Public Overrides Function Create(ByVal dataname As String) As LookupSettings
         MyBase.Create(dataname)
-        Return New LookupSettings("Выбор кредитора", New LookupFilter() {LFilters.Repr2, LSuiteFilters.ContactsAndChildren}, TypeLookup.Standart)  With {.IsMultiSelect = True}
+        Return New LookupSettings("Выбор кредитора", New LookupFilter() {LFilters.Repr2, LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup)  With {.IsMultiSelect = True}
     End Function
 End Class
 Public Class InitLookupCreditor
@@ -258,7 +258,7 @@ Public Class InitLookupCreditor
 	End Property
 	Public Overrides Function Create(ByVal dataname As String) As LookupSettings
 		MyBase.Create(dataname)
-        Return New LookupSettings("Выбор кредитора", New LookupFilter() {LFilters.CreditorsRTK, LFilters.CreditorsTT, LSuiteFilters.ContactsAndChildren}, TypeLookup.Standart) With { _
+        Return New LookupSettings("Выбор кредитора", New LookupFilter() {LFilters.CreditorsRTK, LFilters.CreditorsTT, LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup) With { _
             .IsMultiSelect = True}
     End Function
 End Class
@@ -283,7 +283,7 @@ Public Class InitLookupDebtorAccount
 
 	Public Overrides Function Create(ByVal dataname As String) As LookupSettings
 		MyBase.Create(dataname)
-		Return New LookupSettings("Выбор банковского счета", New LookupFilter() {LFilters.DeptorAccount}, TypeLookup.Light)
+		Return New LookupSettings("Выбор банковского счета", New LookupFilter() {LFilters.DeptorAccount}, TypeLookup.LightLookup)
 	End Function
 End Class
 
@@ -304,7 +304,7 @@ Public Class InitLookupDebtorMakingsAccount
 
 	Public Overrides Function Create(ByVal dataname As String) As LookupSettings
 		MyBase.Create(dataname)
-		Return New LookupSettings("Выбор банковского счета", New LookupFilter() {LFilters.DeptorAccount}, TypeLookup.Light)
+		Return New LookupSettings("Выбор банковского счета", New LookupFilter() {LFilters.DeptorAccount}, TypeLookup.LightLookup)
 	End Function
 End Class
 
@@ -325,7 +325,7 @@ Public Class InitLookupDebtorMortageAccount
 
 	Public Overrides Function Create(ByVal dataname As String) As LookupSettings
 		MyBase.Create(dataname)
-		Return New LookupSettings("Выбор банковского счета", New LookupFilter() {LFilters.DeptorAccount}, TypeLookup.Light)
+		Return New LookupSettings("Выбор банковского счета", New LookupFilter() {LFilters.DeptorAccount}, TypeLookup.LightLookup)
 	End Function
 End Class
 
@@ -346,7 +346,7 @@ Public Class InitLookupConfiscatedBuildingAccount
 
     Public Overrides Function Create(ByVal dataname As String) As LookupSettings
         MyBase.Create(dataname)
-        Return New LookupSettings("Выбор банковского счета", New LookupFilter() {LFilters.DeptorAccount}, TypeLookup.Light)
+        Return New LookupSettings("Выбор банковского счета", New LookupFilter() {LFilters.DeptorAccount}, TypeLookup.LightLookup)
     End Function
 End Class
 
