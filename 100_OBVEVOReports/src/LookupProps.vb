@@ -31,7 +31,7 @@ Public Class LookupProps
 		' Standart and Suite share one form. Any other TypeLookup leaves Lookup unset, and the
 		' AddHandler below then fails.
 		Select Case settings.TypeOfLookup
-			Case TypeLookup.Lookup, TypeLookup.Lookup
+			Case TypeLookup.Lookup
 				Lookup = New StandartLookup.FormLookup(settings)
 			Case TypeLookup.LightLookup
 				Lookup = New LightLookup.FormLightLookup(settings)
