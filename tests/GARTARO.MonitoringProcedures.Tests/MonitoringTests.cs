@@ -3,13 +3,19 @@ using System.Collections.Concurrent;
 using System.Linq;
 using System.Threading.Tasks;
 using System.Windows.Forms;
+using GARTARO.Documents.Core;
+using GARTARO.Documents.Domain;
+using GARTARO.Documents.Implement;
 using GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure;
 using GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Controllers;
 using GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Models;
 using GARTARO.MonitoringProcedures.Main;
 using GARTARO.MonitoringProcedures.Main.DataModels;
 using GARTARO.MonitoringProcedures.ProcedureList;
+using GARTARO.MonitoringProcedures.KommersantMessages.Services;
 using GARTARO.MonitoringProcedures.ProcedureList.Controllers;
+using GARTARO.NameDeclension.Core;
+using GARTARO.NameDeclension.Data;
 using GARTARO.MonitoringProcedures.Seed;
 using Xunit;
 
@@ -136,6 +142,35 @@ public class MonitoringTests : IClassFixture<GartaroDatabase>
             Assert.Contains("Дельта", answer);
             Assert.DoesNotContain("Гамма", answer);
             Assert.DoesNotContain("Эпсилон", answer);
+        }
+    }
+
+    /// <summary>The host program's side: the case data of the notice and the procedure's system type.</summary>
+    class CaseData : ISubmitionMessageProvider
+    {
+        public SubmitionMessageInfo GetInfoForSubmitionMessage(Guid manProcId) => new SubmitionMessageInfo
+        {
+            CourtName = "Арбитражный суд города Москвы", ProcedureStart = new DateTime(2024, 3, 1), CaseNumber = "А40-1234/2024",
+            DebtorName = "ООО \"Сигма\"", DebtorINN = "7701234567", RegisterAddres = "г. Москва, ул. Тверская, д. 1",
+            ManagerName = "Иванов Иван Иванович", ManagerINN = "770100000001", MembershipName = "Ассоциация арбитражных управляющих",
+            CorrespondenceAddres = "101000, г. Москва, а/я 1", IsProcedureStartEqualsManagerAssign = true
+        };
+        public Guid GetSystemProcedureId(Guid procedureTypeId) => procedureTypeId;
+    }
+
+    [Fact]
+    public void Kommersant_notice_text_is_formulated_for_the_procedure_type_with_blanks_for_missing_data()
+    {
+        using (var conn = _db.Open())
+        {
+            var decliner = DeclinerFactory.CreateForString(DeclensionDAOFactory.CreateForPerson(conn));
+            var provider = new KommersantMessageProvider(new CaseData(), new SubmitionMessageService(decliner));
+
+            var notice = provider.FormulateDefaultMessage(Guid.NewGuid(), new Guid(Observation, 0, 0, new byte[8]));
+            Assert.Contains("по делу № А40-1234/2024 в отношении ООО \"Сигма\" (ИНН 7701234567, г. Москва, ул. Тверская, д. 1) введена процедура наблюдения.", notice);
+            Assert.Contains("утвержден Иванов Иван Иванович (ИНН 770100000001, СНИЛС __________)", notice);
+            Assert.EndsWith("Судебное заседание по рассмотрению дела о банкротстве не назначено.", notice);
+            Assert.Equal(string.Empty, provider.FormulateDefaultMessage(Guid.NewGuid(), new Guid(OldObservation, 0, 0, new byte[8])));
         }
     }
 }
