@@ -1,5 +1,4 @@
 using GARTARO.MassReport.Interfaces;
-using GARTARO.WebView2Adapter.Helpers;
 using OBVEVO.WebForms.Helpers;
 using Newtonsoft.Json;
 using OBVEVO.Common;
@@ -250,10 +249,9 @@ namespace GARTARO.MassReport.Forms
             }
 
             ProgressFormShowMessage("Создаем объект Word...");
-            // Word is created through COM by class id and kept in a field. PrintReportInWord uses
+            // Word is created through COM and kept in a field. PrintReportInWord uses
             // the same instance, and KillWordObject quits and releases it.
-            _wordObject = (Microsoft.Office.Interop.Word.Application)Activator.CreateInstance(
-                Marshal.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+            _wordObject = (Microsoft.Office.Interop.Word.Application)Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
 
             // Word stays hidden while documents are built in the background.
             _wordObject.Visible = false;
@@ -402,7 +400,7 @@ namespace GARTARO.MassReport.Forms
             string reportJson = JsonConvert.SerializeObject(report).Replace("\\", "\\\\").Replace("'", "\\'");
             // The id is kept in a field and read back by PrintReportInWord when the page answers
             // with print parameters.
-            _templatePreparingCallbackId = ProcessTimeHelper.Instance.StartSubprocess(ProcessType.TemplatePreparing);
+            _templatePreparingCallbackId = ProcessTimeHelper.Instance.StartSubprocess(ProcessType.HtmlPreparing);
             InvokeScript("window.externalObj.generateReportByTemplate", reportJson);
         }
 
@@ -784,7 +782,7 @@ namespace GARTARO.MassReport.Forms
                 _controllerProvider.UpdateReports(report.ReportList);
 
                 BackgroundTasksInfo task = BackgroundTasksController.NewInfoForGenerationReportAU(_controllerProvider.UserId,
-                    BackgroundTasksController.ConvertTo(report, ReportStatus.Formed));
+                    BackgroundTasksController.ConvertTo(report, ReportStatus.Ready));
 
                 BackgroundTasksDAO.DoInsert(task);
 
@@ -818,7 +816,7 @@ namespace GARTARO.MassReport.Forms
 
                 _controllerProvider.UpdateReports(report.ReportList);
 
-                BackgroundTasksInfo task = BackgroundTasksController.NewInfo(_controllerProvider.UserId, TaskOperationType.MassReport,
+                BackgroundTasksInfo task = BackgroundTasksController.NewInfo(_controllerProvider.UserId, TaskOperationType.GenerationReportAU,
                     BackgroundTasksController.ConvertTo(report, newReportStatus));
 
                 BackgroundTasksDAO.DoInsert(task);

@@ -631,9 +631,9 @@ Namespace OBVEVO.Interop.Controllers
             itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.RecordableProperty))
             itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.Pledge))
             itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.Deputy))
-            itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.Debitor))
-            itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAccount))
-            itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.Other))
+            itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt))
+            itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets))
+            itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.Others))
             itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.NotOnFinancialState))
             itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.IntangibleAssets))
             itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemItemGroups.ProvableInventory))
@@ -651,14 +651,14 @@ Namespace OBVEVO.Interop.Controllers
             ' test compares procedureId with those two types directly, unlike the
             ' ProcedureForPhysical check in ExportDebtor.
             If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CashApartments))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CashResidentialHouse))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.CashOtherRealEstate))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ImmovableProperty))
                 itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MovableProperty))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Planting))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Animals))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Vehicles))
-                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.PledgedProperty))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Cash))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Shares))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ValuableProperty))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Receivables))
+                itemGroupsId.Add(DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.MeansOfIndividualization))
 
             End If
             Dim itemGroupDs As ItemGroupDS = BO.ItemGroupBO.GetListExcludeId(manProcID, itemGroupsId)
@@ -743,8 +743,8 @@ Namespace OBVEVO.Interop.Controllers
             ' DataTable.Merge matches rows by primary key, so a transaction fetched both by
             ' account and by type is kept once only when the table defines a key.
             accounts.AccountTransaction.Merge(BO.AccountTransactionBO.GetByManprocIdTransactionType2(manProcID, DBCommon.AccountingTypeEnum.Income).AccountTransaction)
-            accounts.AccountTransaction.Merge(BO.AccountTransactionBO.GetByManprocIdTransactionType2(manProcID, DBCommon.AccountingTypeEnum.Expences).AccountTransaction)
-            accounts.AccountTransaction.Merge(BO.AccountTransactionBO.GetByManprocIdTransactionType2(manProcID, DBCommon.AccountingTypeEnum.DebtFinancing).AccountTransaction)
+            accounts.AccountTransaction.Merge(BO.AccountTransactionBO.GetByManprocIdTransactionType2(manProcID, DBCommon.AccountingTypeEnum.Outcome).AccountTransaction)
+            accounts.AccountTransaction.Merge(BO.AccountTransactionBO.GetByManprocIdTransactionType2(manProcID, DBCommon.AccountingTypeEnum.Transfer).AccountTransaction)
             For Each accountTransaction As AccountDS.AccountTransactionRow In accounts.AccountTransaction
                 ' The Fedresurs message number is cleared on every transaction, whatever
                 ' ExportNotes says.
@@ -804,9 +804,9 @@ Namespace OBVEVO.Interop.Controllers
             writer.WriteStartElement("MailOthers")
             ' Only these three kinds of other mail are written, one after another, inside
             ' MailOthers.
-            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.REPORT_CREDITOR_CONTACT).MailOther)
-            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.REPORT_CREDITOR_COMMON).MailOther)
-            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.MANAGER_DEMAND_FOR_INFORMATION).MailOther)
+            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.MailAgreement).MailOther)
+            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.MailOrder).MailOther)
+            ExportImportProcedureController.WriteTableDataInXML(writer, BO.MailOtherBO.GetAll(manProcId, DBCommon.MailTypeEnum.MailOther).MailOther)
             writer.WriteEndElement()
             writer.Flush()
             writer.WriteEndElement()

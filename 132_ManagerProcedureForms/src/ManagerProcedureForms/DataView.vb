@@ -171,7 +171,7 @@ Namespace ManagerProcedureForms
                           OrgDeptor.post_index2, OrgDeptor.region2, OrgDeptor.city2, OrgDeptor.a_address2)
 
         ' Contacts created here are always typed OrgDeptor, whatever the analytics record holds.
-        OrgDeptor.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.OrgDeptor)
+        OrgDeptor.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company)
         OrgDeptorDs.Contact.AddContactRow(OrgDeptor)
         ' The contact is saved and journaled before any editor opens, because ContactDialog is
         ' given the contact_id of an already stored contact. Cancelling that dialog therefore
@@ -211,7 +211,7 @@ Namespace ManagerProcedureForms
       Me.IsCreateNewObject = True
       ' Analytics lookups from this list are limited to the Banki category. ContactList2 enables
       ' analytics search without setting a category.
-      Analytics.CategorySearch = OBVEVO.Data.DBCommon.AnalyticsSearchCategories.Banki.ToString
+      Analytics.CategorySearch = OBVEVO.Data.DBCommon.AnalyticsSearchCategories.Банки.ToString
       Analytics.SearchInAnalytics = True
       Me.Columns = {
         New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, ,

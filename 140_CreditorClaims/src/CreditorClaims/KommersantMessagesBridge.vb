@@ -99,7 +99,7 @@ Namespace CreditorClaims
 
             ' The last argument is True only for the BANKROT_FL procedure type; the types are
             ' compared by their GUIDs.
-            Dim IsProcedureStartEqualsManagerAssign As Boolean = CheckProi(ProcedureStart, ManagerAssign, BeginFoundationCourt, AssignFoundationCourt, BeginFoundationType, AssignFoundtaionType, ProcedureStartResolute, ManagerAssignResolute, DBCommon.GetGuid(DBCommon.GetProcedureType(ProcedureInfo.procedure_id, Nothing)).Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BANKROT_FL)))
+            Dim IsProcedureStartEqualsManagerAssign As Boolean = CheckProi(ProcedureStart, ManagerAssign, BeginFoundationCourt, AssignFoundationCourt, BeginFoundationType, AssignFoundtaionType, ProcedureStartResolute, ManagerAssignResolute, DBCommon.GetGuid(DBCommon.GetProcedureType(ProcedureInfo.procedure_id, Nothing)).Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)))
 
             Dim ManName As String = String.Empty
             Dim ManINN As String = String.Empty
@@ -230,9 +230,9 @@ Namespace CreditorClaims
         Private Function CheckProi(bankruptcyStartDate As Date, managerAssignDate As Date, beginFoundationCourt As String, assignFoundationCourt As String, beginFoundationType As DocumentOnInproductionProcedure,
                                    assignFoundtaionType As DocumentOnInproductionProcedure, Optional bankruptcyStartResolutionDate As Date = Nothing, Optional managerAssignResolutionDate As Date = Nothing,
                                    Optional isPersonBankruptcy As Boolean = False) As Boolean
-            If assignFoundtaionType = DocumentOnInproductionProcedure.NoDocument AndAlso Not isPersonBankruptcy Then
+            If assignFoundtaionType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention AndAlso Not isPersonBankruptcy Then
                 Return True
-            ElseIf isPersonBankruptcy AndAlso assignFoundtaionType = DocumentOnInproductionProcedure.ConclusionOnNo Then
+            ElseIf isPersonBankruptcy AndAlso assignFoundtaionType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Solution Then
                 Return True
             ElseIf bankruptcyStartResolutionDate <> Nothing AndAlso managerAssignResolutionDate <> Nothing Then
                 ' Both resolution dates are set, so they must be equal, and so must the court and

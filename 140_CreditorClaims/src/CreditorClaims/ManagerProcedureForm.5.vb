@@ -65,19 +65,19 @@ Partial Public Class ManagerProcedureForm
             End If
             ' Compares the stored row value with the tab selection, since the row has not yet been
             ' refilled from the tabs.
-            If (_managerProcedureData.ManagerProcedure(0).beginFoundation <> 2) AndAlso (_generalTab.BeginFoundation.FoundationType = DocumentOnInproductionProcedure.NoAuditVerdict) Then
+            If (_managerProcedureData.ManagerProcedure(0).beginFoundation <> 2) AndAlso (_generalTab.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) Then
                 stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_OrganiztionZasnovania, Nothing)
             End If
-            If (_managerProcedureData.ManagerProcedure(0).appointFoundation <> 2) AndAlso (_generalTab.ManagerAssingFoundation.FoundationType = DocumentOnInproductionProcedure.NoAuditVerdict) Then
+            If (_managerProcedureData.ManagerProcedure(0).appointFoundation <> 2) AndAlso (_generalTab.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) Then
                 stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_OrganiztionZasnovania2, Nothing)
             End If
-            If (_managerProcedureData.ManagerProcedure(0).deceased_foundation <> 2) AndAlso (_generalTab.DeceasedFoundation.FoundationType = DocumentOnInproductionProcedure.NoAuditVerdict) Then
+            If (_managerProcedureData.ManagerProcedure(0).deceased_foundation <> 2) AndAlso (_generalTab.DeceasedFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) Then
                 stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_OrganiztionZasnovania3, Nothing)
             End If
 
             ' Conversion to an RI retail sale is done entirely by MoveRItoUD and returns early, so
             ' accounts, folders, requirements and EFRSB dates below are not touched.
-            If _procedureState = 3 AndAlso CanMove AndAlso GetProcedureType(_newProcedureTypeId) = ManagerProcedureType.RIretailSale Then
+            If _procedureState = 3 AndAlso CanMove AndAlso GetProcedureType(_newProcedureTypeId) = ManagerProcedureType.DeceasedDebtor Then
                 Dim moveProcedureId As Guid = Guid.Empty
 
                 Dim mover As New MoveRItoUD(DB.g_Connection)
@@ -104,7 +104,7 @@ Partial Public Class ManagerProcedureForm
                     ' when MoveProcedure throws.
                     RemoveHandler mover.RIFolderMoveFail, AddressOf ShowWarning
                 End Try
-            ElseIf _procedureState = 3 AndAlso CanMove AndAlso GetProcedureType(_newProcedureTypeId) = ManagerProcedureType.RDretailSale Then
+            ElseIf _procedureState = 3 AndAlso CanMove AndAlso GetProcedureType(_newProcedureTypeId) = ManagerProcedureType.DebtRestructuring Then
 
                 FillManagerProcedureRow(row)
 
@@ -408,7 +408,7 @@ Partial Public Class ManagerProcedureForm
         ' Если контакт не найден, то добавляем его в базу данных
         Dim newContact As ContactDS.ContactRow = contacts.Contact.NewContactRow()
         newContact.contact_id = Guid.NewGuid()
-        newContact.type_id = GetGuid(ContactType.Physical)
+        newContact.type_id = GetGuid(ContactType.Bank)
         newContact.bank_bik = contact.BIK
         newContact.lastname = contact.Title
         ' The correspondent account is stored in middlename.
