@@ -179,14 +179,14 @@ namespace GARTARO.MonitoringProcedures.RSKS
             _procedureFilter.LoadProceduresByClosed = MapProcedurCloseType(settings.LoadProceduresByClosed);
         }
 
-        private static valvinia.mod.soldebex.bind_ama.ProceduresCloseTypes MapProcedurCloseType(ProceduresCloseTypes proceduresCloseTypes)
+        private static valvinia.mod.soldebex.bind_gartaro.ProceduresCloseTypes MapProcedurCloseType(ProceduresCloseTypes proceduresCloseTypes)
         {
-            if (proceduresCloseTypes == ProceduresCloseTypes.AllOpenProceduresOnly)
-                return valvinia.mod.soldebex.bind_ama.ProceduresCloseTypes.AllOpenProceduresOnly;
-            if (proceduresCloseTypes == ProceduresCloseTypes.AllClosedProceduresOnly)
-                return valvinia.mod.soldebex.bind_ama.ProceduresCloseTypes.AllClosedProceduresOnly;
+            if (proceduresCloseTypes == ProceduresCloseTypes.OnlyOpen)
+                return valvinia.mod.soldebex.bind_gartaro.ProceduresCloseTypes.OnlyOpen;
+            if (proceduresCloseTypes == ProceduresCloseTypes.OnlyClosed)
+                return valvinia.mod.soldebex.bind_gartaro.ProceduresCloseTypes.OnlyClosed;
             // Any value other than the two "only" options maps to All.
-            return valvinia.mod.soldebex.bind_ama.ProceduresCloseTypes.All;
+            return valvinia.mod.soldebex.bind_gartaro.ProceduresCloseTypes.All;
         }
     }
 
@@ -197,10 +197,10 @@ namespace GARTARO.MonitoringProcedures.RSKS
         string GetToken();
     }
 
-    class ProcedureFilter : valvinia.mod.soldebex.bind_ama.IProcedureFilter
+    class ProcedureFilter : valvinia.mod.soldebex.bind_gartaro.IProcedureFilter
     {
         public Guid? FilterByManagerId { get; set; }
         public Guid? FilterByProcedureTypeId { get; set; }
-        public valvinia.mod.soldebex.bind_ama.ProceduresCloseTypes LoadProceduresByClosed { get; set; }
+        public valvinia.mod.soldebex.bind_gartaro.ProceduresCloseTypes LoadProceduresByClosed { get; set; }
     }
 }
