@@ -289,7 +289,7 @@ namespace GARTARO.MonitoringProcedures.RETP
         /// </summary>
         private void SetProcedureFilter(IMonitoringProceduresSettings settings)
         {
-            _amaEdition = settings.AmaEdition;
+            _amaEdition = settings.GartaroEdition;
             _filterByManagerId = settings.FilterByManagerId;
         }
     }

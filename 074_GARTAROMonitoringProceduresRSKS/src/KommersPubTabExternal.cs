@@ -173,7 +173,7 @@ namespace GARTARO.MonitoringProcedures.RSKS
 
         private void SetProcedureFilter(IMonitoringProceduresSettings settings)
         {
-            _amaEdition = settings.AmaEdition;
+            _amaEdition = settings.GartaroEdition;
             _procedureFilter.FilterByManagerId = settings.FilterByManagerId;
             _procedureFilter.FilterByProcedureTypeId = settings.FilterByProcedureTypeId;
             _procedureFilter.LoadProceduresByClosed = MapProcedurCloseType(settings.LoadProceduresByClosed);
