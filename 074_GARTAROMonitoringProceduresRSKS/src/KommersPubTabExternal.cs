@@ -79,7 +79,7 @@ namespace GARTARO.MonitoringProcedures.RSKS
 					Port = uri_root.Port,
 				};
 				var managers_inns = new[] { _managerInn };
-				// In the region edition with no manager filter, the address lists the tax numbers
+				// In the Enterprise edition with no manager filter, the address lists the tax numbers
 				// of all managers, skipping empty ones, rather than only the current one.
 				if (_amaEdition == GartaroEditions.Enterprise && !_procedureFilter.FilterByManagerId.HasValue)
 				{
