@@ -1,6 +1,6 @@
 using GARTARO.AutomationEFRSB.Controllers;
 using GARTARO.AutomationEFRSB.Forms;
-using GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb;
+using static GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb;
 using GARTARO.AutomationEFRSB.Models;
 using GARTARO.EFRSB.DB.Models;
 using GARTARO.EFRSB.DB.Datasets;

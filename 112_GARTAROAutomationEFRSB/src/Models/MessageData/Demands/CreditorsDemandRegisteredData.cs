@@ -1,4 +1,3 @@
-using GARTARO.AutomationEFRSB.Models.MessageData.Common;
 
 namespace GARTARO.AutomationEFRSB.Models.MessageData.Demands
 {
