@@ -6,6 +6,8 @@ using System.Windows.Forms;
 using GARTARO.Documents.Core;
 using GARTARO.Documents.Domain;
 using GARTARO.Documents.Implement;
+using GARTARO.MonitoringProcedures.CreditorClaim;
+using GARTARO.MonitoringProcedures.CreditorClaim.Interfaces;
 using GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure;
 using GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Controllers;
 using GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Models;
@@ -171,6 +173,63 @@ public class MonitoringTests : IClassFixture<GartaroDatabase>
             Assert.Contains("утвержден Иванов Иван Иванович (ИНН 770100000001, СНИЛС __________)", notice);
             Assert.EndsWith("Судебное заседание по рассмотрению дела о банкротстве не назначено.", notice);
             Assert.Equal(string.Empty, provider.FormulateDefaultMessage(Guid.NewGuid(), new Guid(OldObservation, 0, 0, new byte[8])));
+        }
+    }
+
+    /// <summary>The host program's side of the claims tab: the confirmation is answered yes.</summary>
+    class ClaimsBridge : IBridgeCreditorClaimTab
+    {
+        public void DoSendStatistic(string json) { }
+        public void AlertInfo(string message, IWin32Window owner = null) { }
+        public bool OkCancel(string message, IWin32Window owner = null) => true;
+        public bool OpenClaimProps(GARTARO.MonitoringProcedures.CreditorClaim.Models.TabItemInfo item, IWin32Window owner = null) => false;
+        public OBVEVO.Domain.CreditorClaim.ClaimReviewSent? OpenRevocationMark(Guid claimId, IWin32Window owner = null) => null;
+        public bool AboutReceiving(GARTARO.MonitoringProcedures.CreditorClaim.Models.QueryInfo query, IWin32Window owner = null) => false;
+        public bool AboutInclusion(GARTARO.MonitoringProcedures.CreditorClaim.Models.QueryInfo query, IWin32Window owner = null) => false;
+        public void OpenCreditorSelectForEfsrb(IWin32Window owner = null) { }
+    }
+
+    Guid Claim(Guid manProcId, string creditor, short queue, bool receiptPublished, bool registeredPublished)
+    {
+        Guid contact = Guid.NewGuid(), registry = Guid.NewGuid(), claim = Guid.NewGuid();
+        _db.Insert("Contact", ("contact_id", contact), ("lastname", creditor), ("type_id", new Guid("00000003-0000-0000-0000-000000000000")));
+        _db.Insert("CreditorRegistry", ("registry_id", registry), ("contact_id", contact), ("manproc_id", manProcId), ("queue", queue));
+        _db.Insert("CreditorClaim", ("claim_id", claim), ("root_id", claim), ("registry_id", registry), ("claim_sum", 1000m),
+            ("receipt_date", new DateTime(2024, 4, 1)), ("include", false), ("is_denied", false));
+        foreach (var (type, published) in new[] { ((short)25, receiptPublished), ((short)26, registeredPublished) })
+            if (published)
+                _db.Insert("EfrsbDemand", ("id", Guid.NewGuid()), ("item_id", claim), ("item_type", (short)6), ("message_type", type),
+                    ("message_number", "1500" + type), ("message_date", new DateTime(2024, 4, 3)));
+        return claim;
+    }
+
+    [Fact]
+    public void Claims_tab_lists_claims_whose_EFRSB_messages_are_missing_and_drops_a_claim_denied_inclusion()
+    {
+        var manProcId = _db.Procedure(Manager, "Каппа", Competitive);
+        Claim(manProcId, "Кредит-Один", 3, receiptPublished: true, registeredPublished: false);
+        var second = Claim(manProcId, "Кредит-Два", 3, receiptPublished: false, registeredPublished: false);
+        Claim(manProcId, "Кредит-Три", 3, receiptPublished: true, registeredPublished: true);
+        Claim(manProcId, "Кредит-Текущий", 12, receiptPublished: false, registeredPublished: false);
+
+        using (var form = new Form())
+        {
+            Assert.NotEqual(IntPtr.Zero, form.Handle);
+            var page = new Page();
+            var tab = new CreditorClaimTabExternal(new ClaimsBridge());
+            tab.OnTabInit(page, form, new MonitoringProceduresSettings { FilterByManagerId = Manager });
+
+            var all = page.Answer(tab.GetData("{\"FilterModel\":{\"limit\":10}}"));
+            Assert.Contains("Кредит-Один", all);
+            Assert.Contains("Кредит-Два", all);
+            Assert.DoesNotContain("Кредит-Три", all);
+            Assert.DoesNotContain("Кредит-Текущий", all);
+            var receiptNotPublished = page.Answer(tab.GetData("{\"FilterModel\":{\"limit\":10,\"ReceivingCreditorDemandFilter\":1}}"));
+            Assert.DoesNotContain("Кредит-Один", receiptNotPublished);
+            Assert.Contains("Кредит-Два", receiptNotPublished);
+
+            page.Answer(tab.DeniedInclusionInRegister("{\"Claim\":{\"ClaimId\":\"" + second + "\"}}"));
+            Assert.DoesNotContain("Кредит-Два", page.Answer(tab.GetData("{\"FilterModel\":{\"limit\":10}}")));
         }
     }
 }
