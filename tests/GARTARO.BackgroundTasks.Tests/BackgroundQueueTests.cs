@@ -1,8 +1,10 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
 using GARTARO.BackgroundTasks.Controllers;
 using GARTARO.BackgroundTasks.DAO;
+using GARTARO.BackgroundTasks.ManagerReportAU;
 using OBVEVO.Domain.BackgroundTasks;
 using OBVEVO.Domain.BackgroundTasks.Operation;
 using Xunit;
@@ -57,5 +59,18 @@ public class BackgroundQueueTests : IClassFixture<GartaroDatabase>
         BackgroundTasksDAO.SetWaitingOnAllRunningTasks();
         Assert.Equal(TaskCurrentStatusType.Waiting, BackgroundTasksDAO.GetById(running.Id).TaskCurrentStatus);
         Assert.Equal(oldest.Id, BackgroundTasksDAO.GetBackgroundTasksInfoForRun(5, author).First().Id);
+    }
+
+    [Fact]
+    public void AU_report_page_is_rendered_by_the_template_script_from_the_report_data()
+    {
+        // A template script as the program's html folder holds it: an AMD module with a text dependency.
+        var script = Path.Combine(Path.GetTempPath(), "managerReportAU_" + Guid.NewGuid().ToString("N") + ".js");
+        File.WriteAllText(script, "define('txt!header', [], function() { return '<h1>Отчёт</h1>'; });" +
+            "define(['txt!header', 'moment'], function(header, moment) { return { GetReportAuTemplateData: function(data) {" +
+            " return header + '<p>' + data.debtor + ': ' + data.claims.length + '</p>'; } }; });");
+
+        Assert.Equal("<h1>Отчёт</h1><p>ООО Сигма: 2</p>",
+            ManagerReportAU.GetHtmlTemplate(script, "{\"debtor\":\"ООО Сигма\",\"claims\":[1,2]}"));
     }
 }
