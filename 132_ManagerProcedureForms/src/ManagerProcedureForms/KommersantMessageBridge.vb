@@ -316,7 +316,7 @@ Public Class KommersantMessageBridge
         queriesRequester.DoSendStatisticToDatamart(statisticSection, Nothing)
     End Sub
 
-    Public Function GetSystemProcedureId(manProcId As Guid) As Guid Implements KommersantMessages.IKommersantMessagesBridge.GetSystemProcedureId
+    Public Function GetSystemProcedureId(manProcId As Guid) As Guid Implements ISubmitionMessageProvider.GetSystemProcedureId
         Return DBCommon.GetGuid(DBCommon.GetProcedureType(manProcId, Nothing))
 
     End Function

@@ -370,7 +370,7 @@ Namespace CreditorClaims
         ''' <param name="mpId"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function GetSystemProcedureId(ByVal mpId As Guid) As Guid Implements IKommersantMessagesBridge.GetSystemProcedureId
+        Public Function GetSystemProcedureId(ByVal mpId As Guid) As Guid Implements ISubmitionMessageProvider.GetSystemProcedureId
             Return DBCommon.GetGuid(DBCommon.GetProcedureType(mpId, Nothing))
         End Function
 
