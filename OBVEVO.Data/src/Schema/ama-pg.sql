@@ -1287,7 +1287,7 @@ CREATE TABLE Logs (
 );
 ALTER TABLE UserList ADD COLUMN accesslevel integer;
 ALTER TABLE UserList ADD COLUMN account_summary_settings text;
-ALTER TABLE UserList ADD COLUMN data_exchange_finish text;
+ALTER TABLE UserList ADD COLUMN data_exchange_finish timestamp;
 ALTER TABLE UserList ADD COLUMN data_exchange_settings text;
 ALTER TABLE UserList ADD COLUMN email text;
 ALTER TABLE UserList ADD COLUMN fullname text;
@@ -1425,7 +1425,12 @@ ALTER TABLE ProcedureList ADD COLUMN managertitle text;
 ALTER TABLE ProcedureList ADD COLUMN padezh_name text;
 CREATE TABLE Suggestion (
     custom boolean,
-    id_suggestion text,
+    id_suggestion uuid PRIMARY KEY,
     suggestion_text text
 );
 
+
+-- ===== BO part A: managers, users, procedures =================================================
+-- When the user last switched to a procedure (ManagerProcedureBO.UpdateAMAProcedureSwitchDate;
+-- the closing of long-unused procedures reads it).
+ALTER TABLE ManagerProcedure ADD COLUMN gartaro_procedure_switch_date timestamp;

@@ -338,7 +338,7 @@ Partial Public Class UserDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddUserRow(ByVal user_id As System.Guid, ByVal accesslevel As Integer, ByVal account_summary_settings As String, ByVal data_exchange_finish As String, ByVal data_exchange_settings As String, ByVal email As String, ByVal fullname As String, ByVal login As String, ByVal manager_id As System.Guid, ByVal notify_about_task As String, ByVal open_create_form_claim_cur As Boolean, ByVal password As String, ByVal position As String, ByVal scheduller_options As String, ByVal settings_auto_exclude_living_wage As Short) As UserRow
+        Public Overloads Function AddUserRow(ByVal user_id As System.Guid, ByVal accesslevel As Integer, ByVal account_summary_settings As String, ByVal data_exchange_finish As Date, ByVal data_exchange_settings As String, ByVal email As String, ByVal fullname As String, ByVal login As String, ByVal manager_id As System.Guid, ByVal notify_about_task As String, ByVal open_create_form_claim_cur As Boolean, ByVal password As String, ByVal position As String, ByVal scheduller_options As String, ByVal settings_auto_exclude_living_wage As Short) As UserRow
             Dim rowUserRow As UserRow = CType(Me.NewRow,UserRow)
             rowUserRow.ItemArray = New Object() {user_id, accesslevel, account_summary_settings, data_exchange_finish, data_exchange_settings, email, fullname, login, manager_id, notify_about_task, open_create_form_claim_cur, password, position, scheduller_options, settings_auto_exclude_living_wage}
             Me.Rows.Add(rowUserRow)
@@ -383,7 +383,7 @@ Partial Public Class UserDS
             Me.Columns.Add(Me.columnaccesslevel)
             Me.columnaccount_summary_settings = New System.Data.DataColumn("account_summary_settings", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnaccount_summary_settings)
-            Me.columndata_exchange_finish = New System.Data.DataColumn("data_exchange_finish", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columndata_exchange_finish = New System.Data.DataColumn("data_exchange_finish", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndata_exchange_finish)
             Me.columndata_exchange_settings = New System.Data.DataColumn("data_exchange_settings", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndata_exchange_settings)
@@ -503,10 +503,10 @@ Partial Public Class UserDS
             End Set
         End Property
         
-        Public Property data_exchange_finish() As String
+        Public Property data_exchange_finish() As Date
             Get
                 Try 
-                    Return CType(Me(Me.tableUser.data_exchange_finishColumn),String)
+                    Return CType(Me(Me.tableUser.data_exchange_finishColumn),Date)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -242,7 +242,7 @@ Partial Public Class SuggestionDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddSuggestionRow(ByVal custom As Boolean, ByVal id_suggestion As String, ByVal suggestion_text As String) As SuggestionRow
+        Public Overloads Function AddSuggestionRow(ByVal custom As Boolean, ByVal id_suggestion As System.Guid, ByVal suggestion_text As String) As SuggestionRow
             Dim rowSuggestionRow As SuggestionRow = CType(Me.NewRow,SuggestionRow)
             rowSuggestionRow.ItemArray = New Object() {custom, id_suggestion, suggestion_text}
             Me.Rows.Add(rowSuggestionRow)
@@ -267,7 +267,7 @@ Partial Public Class SuggestionDS
         Private Sub InitClass()
             Me.columncustom = New System.Data.DataColumn("custom", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncustom)
-            Me.columnid_suggestion = New System.Data.DataColumn("id_suggestion", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnid_suggestion = New System.Data.DataColumn("id_suggestion", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnid_suggestion)
             Me.columnsuggestion_text = New System.Data.DataColumn("suggestion_text", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsuggestion_text)
@@ -342,10 +342,10 @@ Partial Public Class SuggestionDS
             End Set
         End Property
         
-        Public Property id_suggestion() As String
+        Public Property id_suggestion() As System.Guid
             Get
                 Try 
-                    Return CType(Me(Me.tableSuggestion.id_suggestionColumn),String)
+                    Return CType(Me(Me.tableSuggestion.id_suggestionColumn),System.Guid)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
