@@ -1271,12 +1271,15 @@ CREATE TABLE MailRegistry (
 
 -- ===== DataSet family: Manager ===============================================================
 CREATE TABLE Header (
-    document_id uuid NOT NULL,
-    dont_use_logo text,
+    manager_id uuid NOT NULL,
+    document_id uuid,
+    dont_use_logo boolean,
     logo text,
-    logo_image text,
-    logo_zoom text,
-    PRIMARY KEY (document_id)
+    logo_image bytea,
+    logo_zoom bigint,
+    logo_width bigint,
+    logo_height bigint,
+    PRIMARY KEY (manager_id)
 );
 CREATE TABLE Logs (
     act_event text,
@@ -1434,3 +1437,12 @@ CREATE TABLE Suggestion (
 -- When the user last switched to a procedure (ManagerProcedureBO.UpdateAMAProcedureSwitchDate;
 -- the closing of long-unused procedures reads it).
 ALTER TABLE ManagerProcedure ADD COLUMN gartaro_procedure_switch_date timestamp;
+-- The hash of the file last sent to the data mart for a procedure (DataExchangeBO.UpdateDataMartFileHash).
+ALTER TABLE DataExchange ADD COLUMN datamart_file_hash text;
+-- The news the program received (NewsBO; news_id is the object_id of its message).
+CREATE TABLE News (
+    news_id uuid PRIMARY KEY,
+    title text,
+    content text,
+    is_voting boolean
+);

@@ -175,6 +175,12 @@ Partial Public Class HeaderDS
         
         Private columnlogo_zoom As System.Data.DataColumn
         
+        Private columnmanager_id As System.Data.DataColumn
+        
+        Private columnlogo_width As System.Data.DataColumn
+        
+        Private columnlogo_height As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "Header"
@@ -240,6 +246,24 @@ Partial Public Class HeaderDS
             End Get
         End Property
         
+        Public ReadOnly Property manager_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnmanager_id
+            End Get
+        End Property
+        
+        Public ReadOnly Property logo_widthColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnlogo_width
+            End Get
+        End Property
+        
+        Public ReadOnly Property logo_heightColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnlogo_height
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As HeaderRow
             Get
                 Return CType(Me.Rows(index),HeaderRow)
@@ -258,9 +282,9 @@ Partial Public Class HeaderDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddHeaderRow(ByVal document_id As System.Guid, ByVal dont_use_logo As String, ByVal logo As String, ByVal logo_image As String, ByVal logo_zoom As String) As HeaderRow
+        Public Overloads Function AddHeaderRow(ByVal document_id As System.Guid, ByVal dont_use_logo As Boolean, ByVal logo As String, ByVal logo_image As Byte(), ByVal logo_zoom As Long, ByVal manager_id As System.Guid, ByVal logo_width As Long, ByVal logo_height As Long) As HeaderRow
             Dim rowHeaderRow As HeaderRow = CType(Me.NewRow,HeaderRow)
-            rowHeaderRow.ItemArray = New Object() {document_id, dont_use_logo, logo, logo_image, logo_zoom}
+            rowHeaderRow.ItemArray = New Object() {document_id, dont_use_logo, logo, logo_image, logo_zoom, manager_id, logo_width, logo_height}
             Me.Rows.Add(rowHeaderRow)
             Return rowHeaderRow
         End Function
@@ -280,19 +304,28 @@ Partial Public Class HeaderDS
             Me.columnlogo = Me.Columns("logo")
             Me.columnlogo_image = Me.Columns("logo_image")
             Me.columnlogo_zoom = Me.Columns("logo_zoom")
+            Me.columnmanager_id = Me.Columns("manager_id")
+            Me.columnlogo_width = Me.Columns("logo_width")
+            Me.columnlogo_height = Me.Columns("logo_height")
         End Sub
         
         Private Sub InitClass()
             Me.columndocument_id = New System.Data.DataColumn("document_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndocument_id)
-            Me.columndont_use_logo = New System.Data.DataColumn("dont_use_logo", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columndont_use_logo = New System.Data.DataColumn("dont_use_logo", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndont_use_logo)
             Me.columnlogo = New System.Data.DataColumn("logo", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnlogo)
-            Me.columnlogo_image = New System.Data.DataColumn("logo_image", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnlogo_image = New System.Data.DataColumn("logo_image", GetType(Byte()), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnlogo_image)
-            Me.columnlogo_zoom = New System.Data.DataColumn("logo_zoom", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnlogo_zoom = New System.Data.DataColumn("logo_zoom", GetType(Long), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnlogo_zoom)
+            Me.columnmanager_id = New System.Data.DataColumn("manager_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnmanager_id)
+            Me.columnlogo_width = New System.Data.DataColumn("logo_width", GetType(Long), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnlogo_width)
+            Me.columnlogo_height = New System.Data.DataColumn("logo_height", GetType(Long), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnlogo_height)
         End Sub
         
         Public Function NewHeaderRow() As HeaderRow
@@ -364,10 +397,10 @@ Partial Public Class HeaderDS
             End Set
         End Property
         
-        Public Property dont_use_logo() As String
+        Public Property dont_use_logo() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableHeader.dont_use_logoColumn),String)
+                    Return CType(Me(Me.tableHeader.dont_use_logoColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -390,10 +423,10 @@ Partial Public Class HeaderDS
             End Set
         End Property
         
-        Public Property logo_image() As String
+        Public Property logo_image() As Byte()
             Get
                 Try 
-                    Return CType(Me(Me.tableHeader.logo_imageColumn),String)
+                    Return CType(Me(Me.tableHeader.logo_imageColumn),Byte())
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -403,16 +436,55 @@ Partial Public Class HeaderDS
             End Set
         End Property
         
-        Public Property logo_zoom() As String
+        Public Property logo_zoom() As Long
             Get
                 Try 
-                    Return CType(Me(Me.tableHeader.logo_zoomColumn),String)
+                    Return CType(Me(Me.tableHeader.logo_zoomColumn),Long)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
             End Get
             Set
                 Me(Me.tableHeader.logo_zoomColumn) = value
+            End Set
+        End Property
+        
+        Public Property manager_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableHeader.manager_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableHeader.manager_idColumn) = value
+            End Set
+        End Property
+        
+        Public Property logo_width() As Long
+            Get
+                Try 
+                    Return CType(Me(Me.tableHeader.logo_widthColumn),Long)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableHeader.logo_widthColumn) = value
+            End Set
+        End Property
+        
+        Public Property logo_height() As Long
+            Get
+                Try 
+                    Return CType(Me(Me.tableHeader.logo_heightColumn),Long)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableHeader.logo_heightColumn) = value
             End Set
         End Property
         
@@ -454,6 +526,30 @@ Partial Public Class HeaderDS
         
         Public Sub Setlogo_zoomNull()
             Me(Me.tableHeader.logo_zoomColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Ismanager_idNull() As Boolean
+            Return Me.IsNull(Me.tableHeader.manager_idColumn)
+        End Function
+        
+        Public Sub Setmanager_idNull()
+            Me(Me.tableHeader.manager_idColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Islogo_widthNull() As Boolean
+            Return Me.IsNull(Me.tableHeader.logo_widthColumn)
+        End Function
+        
+        Public Sub Setlogo_widthNull()
+            Me(Me.tableHeader.logo_widthColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Islogo_heightNull() As Boolean
+            Return Me.IsNull(Me.tableHeader.logo_heightColumn)
+        End Function
+        
+        Public Sub Setlogo_heightNull()
+            Me(Me.tableHeader.logo_heightColumn) = System.Convert.DBNull
         End Sub
     End Class
     
