@@ -520,7 +520,7 @@ Partial Public Class ManagerProcedureTeamDS
                     ByVal doc_number As String,  _
                     ByVal expiration_date As Date,  _
                     ByVal expiration_desc As String,  _
-                    ByVal expiration_type As String,  _
+                    ByVal expiration_type As Integer,  _
                     ByVal firstname As String,  _
                     ByVal founding_source As String,  _
                     ByVal fullname As String,  _
@@ -538,7 +538,7 @@ Partial Public Class ManagerProcedureTeamDS
                     ByVal payment_on_day_off As String,  _
                     ByVal payment_type As Integer,  _
                     ByVal queue As Integer,  _
-                    ByVal regularity As String,  _
+                    ByVal regularity As Long,  _
                     ByVal starting_date As Date,  _
                     ByVal team_id As System.Guid,  _
                     ByVal terminated_date As Date,  _
@@ -624,7 +624,7 @@ Partial Public Class ManagerProcedureTeamDS
             Me.Columns.Add(Me.columnexpiration_date)
             Me.columnexpiration_desc = New System.Data.DataColumn("expiration_desc", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnexpiration_desc)
-            Me.columnexpiration_type = New System.Data.DataColumn("expiration_type", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnexpiration_type = New System.Data.DataColumn("expiration_type", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnexpiration_type)
             Me.columnfirstname = New System.Data.DataColumn("firstname", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnfirstname)
@@ -660,7 +660,7 @@ Partial Public Class ManagerProcedureTeamDS
             Me.Columns.Add(Me.columnpayment_type)
             Me.columnqueue = New System.Data.DataColumn("queue", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnqueue)
-            Me.columnregularity = New System.Data.DataColumn("regularity", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnregularity = New System.Data.DataColumn("regularity", GetType(Long), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnregularity)
             Me.columnstarting_date = New System.Data.DataColumn("starting_date", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnstarting_date)
@@ -897,10 +897,10 @@ Partial Public Class ManagerProcedureTeamDS
             End Set
         End Property
         
-        Public Property expiration_type() As String
+        Public Property expiration_type() As Integer
             Get
                 Try 
-                    Return CType(Me(Me.tableManagerProcedureTeam.expiration_typeColumn),String)
+                    Return CType(Me(Me.tableManagerProcedureTeam.expiration_typeColumn),Integer)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1131,10 +1131,10 @@ Partial Public Class ManagerProcedureTeamDS
             End Set
         End Property
         
-        Public Property regularity() As String
+        Public Property regularity() As Long
             Get
                 Try 
-                    Return CType(Me(Me.tableManagerProcedureTeam.regularityColumn),String)
+                    Return CType(Me(Me.tableManagerProcedureTeam.regularityColumn),Long)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -179,6 +179,18 @@ Partial Public Class ViewMngProcActionDS
         
         Private columnaction_id As System.Data.DataColumn
         
+        Private columna_from_date As System.Data.DataColumn
+        
+        Private columna_preposition_of_time As System.Data.DataColumn
+        
+        Private columna_skip_months As System.Data.DataColumn
+        
+        Private columna_skip_days As System.Data.DataColumn
+        
+        Private columna_work_days As System.Data.DataColumn
+        
+        Private columna_planned_date As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "ViewMngProcAction"
@@ -256,6 +268,42 @@ Partial Public Class ViewMngProcActionDS
             End Get
         End Property
         
+        Public ReadOnly Property a_from_dateColumn() As System.Data.DataColumn
+            Get
+                Return Me.columna_from_date
+            End Get
+        End Property
+        
+        Public ReadOnly Property a_preposition_of_timeColumn() As System.Data.DataColumn
+            Get
+                Return Me.columna_preposition_of_time
+            End Get
+        End Property
+        
+        Public ReadOnly Property a_skip_monthsColumn() As System.Data.DataColumn
+            Get
+                Return Me.columna_skip_months
+            End Get
+        End Property
+        
+        Public ReadOnly Property a_skip_daysColumn() As System.Data.DataColumn
+            Get
+                Return Me.columna_skip_days
+            End Get
+        End Property
+        
+        Public ReadOnly Property a_work_daysColumn() As System.Data.DataColumn
+            Get
+                Return Me.columna_work_days
+            End Get
+        End Property
+        
+        Public ReadOnly Property a_planned_dateColumn() As System.Data.DataColumn
+            Get
+                Return Me.columna_planned_date
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As ViewMngProcActionRow
             Get
                 Return CType(Me.Rows(index),ViewMngProcActionRow)
@@ -274,9 +322,9 @@ Partial Public Class ViewMngProcActionDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddViewMngProcActionRow(ByVal a_deadline As String, ByVal a_deadline_desc As String, ByVal a_deadline_modified As String, ByVal a_done As Boolean, ByVal a_done_date As Date, ByVal a_is_hided As Boolean, ByVal action_id As System.Guid) As ViewMngProcActionRow
+        Public Overloads Function AddViewMngProcActionRow(ByVal a_deadline As Integer, ByVal a_deadline_desc As String, ByVal a_deadline_modified As Boolean, ByVal a_done As Boolean, ByVal a_done_date As Date, ByVal a_is_hided As Boolean, ByVal action_id As System.Guid, ByVal a_from_date As String, ByVal a_preposition_of_time As String, ByVal a_skip_months As Integer, ByVal a_skip_days As Integer, ByVal a_work_days As Boolean, ByVal a_planned_date As Date) As ViewMngProcActionRow
             Dim rowViewMngProcActionRow As ViewMngProcActionRow = CType(Me.NewRow,ViewMngProcActionRow)
-            rowViewMngProcActionRow.ItemArray = New Object() {a_deadline, a_deadline_desc, a_deadline_modified, a_done, a_done_date, a_is_hided, action_id}
+            rowViewMngProcActionRow.ItemArray = New Object() {a_deadline, a_deadline_desc, a_deadline_modified, a_done, a_done_date, a_is_hided, action_id, a_from_date, a_preposition_of_time, a_skip_months, a_skip_days, a_work_days, a_planned_date}
             Me.Rows.Add(rowViewMngProcActionRow)
             Return rowViewMngProcActionRow
         End Function
@@ -298,14 +346,20 @@ Partial Public Class ViewMngProcActionDS
             Me.columna_done_date = Me.Columns("a_done_date")
             Me.columna_is_hided = Me.Columns("a_is_hided")
             Me.columnaction_id = Me.Columns("action_id")
+            Me.columna_from_date = Me.Columns("a_from_date")
+            Me.columna_preposition_of_time = Me.Columns("a_preposition_of_time")
+            Me.columna_skip_months = Me.Columns("a_skip_months")
+            Me.columna_skip_days = Me.Columns("a_skip_days")
+            Me.columna_work_days = Me.Columns("a_work_days")
+            Me.columna_planned_date = Me.Columns("a_planned_date")
         End Sub
         
         Private Sub InitClass()
-            Me.columna_deadline = New System.Data.DataColumn("a_deadline", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columna_deadline = New System.Data.DataColumn("a_deadline", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columna_deadline)
             Me.columna_deadline_desc = New System.Data.DataColumn("a_deadline_desc", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columna_deadline_desc)
-            Me.columna_deadline_modified = New System.Data.DataColumn("a_deadline_modified", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columna_deadline_modified = New System.Data.DataColumn("a_deadline_modified", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columna_deadline_modified)
             Me.columna_done = New System.Data.DataColumn("a_done", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columna_done)
@@ -315,6 +369,18 @@ Partial Public Class ViewMngProcActionDS
             Me.Columns.Add(Me.columna_is_hided)
             Me.columnaction_id = New System.Data.DataColumn("action_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnaction_id)
+            Me.columna_from_date = New System.Data.DataColumn("a_from_date", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columna_from_date)
+            Me.columna_preposition_of_time = New System.Data.DataColumn("a_preposition_of_time", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columna_preposition_of_time)
+            Me.columna_skip_months = New System.Data.DataColumn("a_skip_months", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columna_skip_months)
+            Me.columna_skip_days = New System.Data.DataColumn("a_skip_days", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columna_skip_days)
+            Me.columna_work_days = New System.Data.DataColumn("a_work_days", GetType(Boolean), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columna_work_days)
+            Me.columna_planned_date = New System.Data.DataColumn("a_planned_date", GetType(Date), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columna_planned_date)
         End Sub
         
         Public Function NewViewMngProcActionRow() As ViewMngProcActionRow
@@ -373,10 +439,10 @@ Partial Public Class ViewMngProcActionDS
             Me.tableViewMngProcAction = CType(Me.Table,ViewMngProcActionDataTable)
         End Sub
         
-        Public Property a_deadline() As String
+        Public Property a_deadline() As Integer
             Get
                 Try 
-                    Return CType(Me(Me.tableViewMngProcAction.a_deadlineColumn),String)
+                    Return CType(Me(Me.tableViewMngProcAction.a_deadlineColumn),Integer)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -399,10 +465,10 @@ Partial Public Class ViewMngProcActionDS
             End Set
         End Property
         
-        Public Property a_deadline_modified() As String
+        Public Property a_deadline_modified() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableViewMngProcAction.a_deadline_modifiedColumn),String)
+                    Return CType(Me(Me.tableViewMngProcAction.a_deadline_modifiedColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -464,6 +530,84 @@ Partial Public Class ViewMngProcActionDS
             End Set
         End Property
         
+        Public Property a_from_date() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableViewMngProcAction.a_from_dateColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableViewMngProcAction.a_from_dateColumn) = value
+            End Set
+        End Property
+        
+        Public Property a_preposition_of_time() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableViewMngProcAction.a_preposition_of_timeColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableViewMngProcAction.a_preposition_of_timeColumn) = value
+            End Set
+        End Property
+        
+        Public Property a_skip_months() As Integer
+            Get
+                Try 
+                    Return CType(Me(Me.tableViewMngProcAction.a_skip_monthsColumn),Integer)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableViewMngProcAction.a_skip_monthsColumn) = value
+            End Set
+        End Property
+        
+        Public Property a_skip_days() As Integer
+            Get
+                Try 
+                    Return CType(Me(Me.tableViewMngProcAction.a_skip_daysColumn),Integer)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableViewMngProcAction.a_skip_daysColumn) = value
+            End Set
+        End Property
+        
+        Public Property a_work_days() As Boolean
+            Get
+                Try 
+                    Return CType(Me(Me.tableViewMngProcAction.a_work_daysColumn),Boolean)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableViewMngProcAction.a_work_daysColumn) = value
+            End Set
+        End Property
+        
+        Public Property a_planned_date() As Date
+            Get
+                Try 
+                    Return CType(Me(Me.tableViewMngProcAction.a_planned_dateColumn),Date)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableViewMngProcAction.a_planned_dateColumn) = value
+            End Set
+        End Property
+        
         Public Function Isa_deadlineNull() As Boolean
             Return Me.IsNull(Me.tableViewMngProcAction.a_deadlineColumn)
         End Function
@@ -518,6 +662,54 @@ Partial Public Class ViewMngProcActionDS
         
         Public Sub Setaction_idNull()
             Me(Me.tableViewMngProcAction.action_idColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isa_from_dateNull() As Boolean
+            Return Me.IsNull(Me.tableViewMngProcAction.a_from_dateColumn)
+        End Function
+        
+        Public Sub Seta_from_dateNull()
+            Me(Me.tableViewMngProcAction.a_from_dateColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isa_preposition_of_timeNull() As Boolean
+            Return Me.IsNull(Me.tableViewMngProcAction.a_preposition_of_timeColumn)
+        End Function
+        
+        Public Sub Seta_preposition_of_timeNull()
+            Me(Me.tableViewMngProcAction.a_preposition_of_timeColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isa_skip_monthsNull() As Boolean
+            Return Me.IsNull(Me.tableViewMngProcAction.a_skip_monthsColumn)
+        End Function
+        
+        Public Sub Seta_skip_monthsNull()
+            Me(Me.tableViewMngProcAction.a_skip_monthsColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isa_skip_daysNull() As Boolean
+            Return Me.IsNull(Me.tableViewMngProcAction.a_skip_daysColumn)
+        End Function
+        
+        Public Sub Seta_skip_daysNull()
+            Me(Me.tableViewMngProcAction.a_skip_daysColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isa_work_daysNull() As Boolean
+            Return Me.IsNull(Me.tableViewMngProcAction.a_work_daysColumn)
+        End Function
+        
+        Public Sub Seta_work_daysNull()
+            Me(Me.tableViewMngProcAction.a_work_daysColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isa_planned_dateNull() As Boolean
+            Return Me.IsNull(Me.tableViewMngProcAction.a_planned_dateColumn)
+        End Function
+        
+        Public Sub Seta_planned_dateNull()
+            Me(Me.tableViewMngProcAction.a_planned_dateColumn) = System.Convert.DBNull
         End Sub
     End Class
     
