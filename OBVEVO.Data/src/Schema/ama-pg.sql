@@ -1446,3 +1446,22 @@ CREATE TABLE News (
     content text,
     is_voting boolean
 );
+-- The debtors a manager has had (ManagerDeptorBO).
+CREATE TABLE ManagerDeptor (
+    manager_id uuid NOT NULL,
+    deptor_id uuid NOT NULL,
+    PRIMARY KEY (manager_id, deptor_id)
+);
+-- The links of a procedure (LinkBO; link_type is OBVEVO.Common.LinkTypes).
+CREATE TABLE ProcedureLink (
+    manproc_id uuid NOT NULL,
+    link_type integer NOT NULL,
+    PRIMARY KEY (manproc_id, link_type)
+);
+-- The journal of the users' actions (LogsBO, LogsController): who did it, to which record, with which file.
+ALTER TABLE Logs ADD COLUMN log_id uuid PRIMARY KEY;
+ALTER TABLE Logs ADD COLUMN user_id uuid;
+ALTER TABLE Logs ADD COLUMN table_name text;
+ALTER TABLE Logs ADD COLUMN record_id uuid;
+ALTER TABLE Logs ADD COLUMN document_id uuid;
+ALTER TABLE Logs ADD COLUMN file_path text;

@@ -181,6 +181,18 @@ Partial Public Class LogsDS
         
         Private columnname_section As System.Data.DataColumn
         
+        Private columnlog_id As System.Data.DataColumn
+        
+        Private columnuser_id As System.Data.DataColumn
+        
+        Private columntable_name As System.Data.DataColumn
+        
+        Private columnrecord_id As System.Data.DataColumn
+        
+        Private columndocument_id As System.Data.DataColumn
+        
+        Private columnfile_path As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "Logs"
@@ -264,6 +276,42 @@ Partial Public Class LogsDS
             End Get
         End Property
         
+        Public ReadOnly Property log_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnlog_id
+            End Get
+        End Property
+        
+        Public ReadOnly Property user_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnuser_id
+            End Get
+        End Property
+        
+        Public ReadOnly Property table_nameColumn() As System.Data.DataColumn
+            Get
+                Return Me.columntable_name
+            End Get
+        End Property
+        
+        Public ReadOnly Property record_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnrecord_id
+            End Get
+        End Property
+        
+        Public ReadOnly Property document_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columndocument_id
+            End Get
+        End Property
+        
+        Public ReadOnly Property file_pathColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnfile_path
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As LogsRow
             Get
                 Return CType(Me.Rows(index),LogsRow)
@@ -282,9 +330,9 @@ Partial Public Class LogsDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddLogsRow(ByVal _debtor_name As String, ByVal _procedure_name As String, ByVal _user_name As String, ByVal act_event As String, ByVal date_change As Date, ByVal description As String, ByVal manproc_id As System.Guid, ByVal name_section As String) As LogsRow
+        Public Overloads Function AddLogsRow(ByVal _debtor_name As String, ByVal _procedure_name As String, ByVal _user_name As String, ByVal act_event As String, ByVal date_change As Date, ByVal description As String, ByVal manproc_id As System.Guid, ByVal name_section As String, ByVal log_id As System.Guid, ByVal user_id As System.Guid, ByVal table_name As String, ByVal record_id As System.Guid, ByVal document_id As System.Guid, ByVal file_path As String) As LogsRow
             Dim rowLogsRow As LogsRow = CType(Me.NewRow,LogsRow)
-            rowLogsRow.ItemArray = New Object() {_debtor_name, _procedure_name, _user_name, act_event, date_change, description, manproc_id, name_section}
+            rowLogsRow.ItemArray = New Object() {_debtor_name, _procedure_name, _user_name, act_event, date_change, description, manproc_id, name_section, log_id, user_id, table_name, record_id, document_id, file_path}
             Me.Rows.Add(rowLogsRow)
             Return rowLogsRow
         End Function
@@ -307,6 +355,12 @@ Partial Public Class LogsDS
             Me.columndescription = Me.Columns("description")
             Me.columnmanproc_id = Me.Columns("manproc_id")
             Me.columnname_section = Me.Columns("name_section")
+            Me.columnlog_id = Me.Columns("log_id")
+            Me.columnuser_id = Me.Columns("user_id")
+            Me.columntable_name = Me.Columns("table_name")
+            Me.columnrecord_id = Me.Columns("record_id")
+            Me.columndocument_id = Me.Columns("document_id")
+            Me.columnfile_path = Me.Columns("file_path")
         End Sub
         
         Private Sub InitClass()
@@ -326,6 +380,18 @@ Partial Public Class LogsDS
             Me.Columns.Add(Me.columnmanproc_id)
             Me.columnname_section = New System.Data.DataColumn("name_section", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnname_section)
+            Me.columnlog_id = New System.Data.DataColumn("log_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnlog_id)
+            Me.columnuser_id = New System.Data.DataColumn("user_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnuser_id)
+            Me.columntable_name = New System.Data.DataColumn("table_name", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columntable_name)
+            Me.columnrecord_id = New System.Data.DataColumn("record_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnrecord_id)
+            Me.columndocument_id = New System.Data.DataColumn("document_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columndocument_id)
+            Me.columnfile_path = New System.Data.DataColumn("file_path", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnfile_path)
         End Sub
         
         Public Function NewLogsRow() As LogsRow
@@ -488,6 +554,84 @@ Partial Public Class LogsDS
             End Set
         End Property
         
+        Public Property log_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableLogs.log_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableLogs.log_idColumn) = value
+            End Set
+        End Property
+        
+        Public Property user_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableLogs.user_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableLogs.user_idColumn) = value
+            End Set
+        End Property
+        
+        Public Property table_name() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableLogs.table_nameColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableLogs.table_nameColumn) = value
+            End Set
+        End Property
+        
+        Public Property record_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableLogs.record_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableLogs.record_idColumn) = value
+            End Set
+        End Property
+        
+        Public Property document_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableLogs.document_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableLogs.document_idColumn) = value
+            End Set
+        End Property
+        
+        Public Property file_path() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableLogs.file_pathColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableLogs.file_pathColumn) = value
+            End Set
+        End Property
+        
         Public Function Is_debtor_nameNull() As Boolean
             Return Me.IsNull(Me.tableLogs._debtor_nameColumn)
         End Function
@@ -550,6 +694,54 @@ Partial Public Class LogsDS
         
         Public Sub Setname_sectionNull()
             Me(Me.tableLogs.name_sectionColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Islog_idNull() As Boolean
+            Return Me.IsNull(Me.tableLogs.log_idColumn)
+        End Function
+        
+        Public Sub Setlog_idNull()
+            Me(Me.tableLogs.log_idColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isuser_idNull() As Boolean
+            Return Me.IsNull(Me.tableLogs.user_idColumn)
+        End Function
+        
+        Public Sub Setuser_idNull()
+            Me(Me.tableLogs.user_idColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Istable_nameNull() As Boolean
+            Return Me.IsNull(Me.tableLogs.table_nameColumn)
+        End Function
+        
+        Public Sub Settable_nameNull()
+            Me(Me.tableLogs.table_nameColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isrecord_idNull() As Boolean
+            Return Me.IsNull(Me.tableLogs.record_idColumn)
+        End Function
+        
+        Public Sub Setrecord_idNull()
+            Me(Me.tableLogs.record_idColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isdocument_idNull() As Boolean
+            Return Me.IsNull(Me.tableLogs.document_idColumn)
+        End Function
+        
+        Public Sub Setdocument_idNull()
+            Me(Me.tableLogs.document_idColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isfile_pathNull() As Boolean
+            Return Me.IsNull(Me.tableLogs.file_pathColumn)
+        End Function
+        
+        Public Sub Setfile_pathNull()
+            Me(Me.tableLogs.file_pathColumn) = System.Convert.DBNull
         End Sub
     End Class
     
