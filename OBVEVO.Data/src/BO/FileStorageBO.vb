@@ -9,8 +9,8 @@ Namespace BO
     ''' ("Документы Фамилия ИО", or the name kept in Manager.filestorage), in it one folder per
     ''' procedure ("Должник, КП"), under "Архив" once the procedure is closed, and the fixed
     ''' subfolders of a procedure (correspondence, money operations, orders …). The names follow
-    ''' the same rules as GARTARO.Data.CS.FileStorage, so both find the same folders. The Get…Path
-    ''' and Create…/Init… members create the folder they return when it is missing.
+    ''' the same rules as GARTARO.Data.CS.FileStorage, so both find the same folders. The Get…
+    ''' members give a folder's path; the Create…/Init… ones also create it when it is missing.
     ''' </summary>
     Public NotInheritable Class FileStorageBO
 
@@ -87,7 +87,7 @@ Namespace BO
         End Function
 
         Public Shared Function GetManagerFolderPath(ByVal managerId As Guid, Optional ByVal transaction As IDbTransaction = Nothing) As String
-            Return Created(Path.Combine(Root, GetManagerFolderName(managerId, transaction)))
+            Return Path.Combine(Root, GetManagerFolderName(managerId, transaction))
         End Function
 
         ''' <summary>The folder of the closed procedures of a manager.</summary>
@@ -101,7 +101,7 @@ Namespace BO
         End Function
 
         Public Shared Function GetManagerDocumentsFolderPath(ByVal managerId As Guid, Optional ByVal transaction As IDbTransaction = Nothing) As String
-            Return Created(Path.Combine(GetManagerFolderPath(managerId, transaction), ManagerDocumentsFolder))
+            Return Path.Combine(GetManagerFolderPath(managerId, transaction), ManagerDocumentsFolder)
         End Function
 
 #End Region
@@ -126,7 +126,7 @@ Namespace BO
         Public Shared Function GetProcedureFolderPath(ByVal managerId As Guid, ByVal deptorId As Guid, ByVal procedureId As Guid, Optional ByVal transaction As IDbTransaction = Nothing) As String
             Dim procedure As ManagerProcedureDS.ManagerProcedureRow = ManagerProcedureBO.GetById(managerId, procedureId, deptorId, transaction).ManagerProcedure.FirstOrDefault()
             Dim closed As Boolean = procedure IsNot Nothing AndAlso Not procedure.IsclosedNull() AndAlso procedure.closed
-            Return Created(ProcedureFolderPath(managerId, deptorId, procedureId, closed, transaction))
+            Return ProcedureFolderPath(managerId, deptorId, procedureId, closed, transaction)
         End Function
 
         ''' <summary>The folder a procedure has when it is open or closed (not created).</summary>
@@ -148,34 +148,35 @@ Namespace BO
             Return GetProcedureFolderPath(manProcId, transaction)
         End Function
 
-        Private Shared Function ProcedureSubfolder(ByVal manProcId As Guid, ByVal transaction As IDbTransaction, ByVal ParamArray folders As String()) As String
-            Return Created(Path.Combine({GetProcedureFolderPath(manProcId, transaction)}.Concat(folders).ToArray()))
+        Private Shared Function ProcedureSubfolder(ByVal manProcId As Guid, ByVal transaction As IDbTransaction, ByVal create As Boolean, ByVal ParamArray folders As String()) As String
+            Dim folder As String = Path.Combine({GetProcedureFolderPath(manProcId, transaction)}.Concat(folders).ToArray())
+            Return If(create, Created(folder), folder)
         End Function
 
         Public Shared Function CreateCorespondenceFolder(ByVal manProcId As Guid, Optional ByVal transaction As IDbTransaction = Nothing) As String
-            Return ProcedureSubfolder(manProcId, transaction, CorrespondenceFolder)
+            Return ProcedureSubfolder(manProcId, transaction, True, CorrespondenceFolder)
         End Function
 
         ''' <summary>The folder of the procedure's outgoing letters.</summary>
         Public Shared Function GetOutcomesPath(ByVal manProcId As Guid) As String
-            Return ProcedureSubfolder(manProcId, Nothing, CorrespondenceFolder, OutcomesFolder)
+            Return ProcedureSubfolder(manProcId, Nothing, False, CorrespondenceFolder, OutcomesFolder)
         End Function
 
         Public Shared Function GetWorkerOrdersPath(ByVal manProcId As Guid) As String
-            Return ProcedureSubfolder(manProcId, Nothing, OrdersFolder)
+            Return ProcedureSubfolder(manProcId, Nothing, False, OrdersFolder)
         End Function
 
         ''' <summary>The folder of the procedure's money operations (its income, costs and transfers below it).</summary>
         Public Shared Function CreateMoneyOperationFolder(ByVal manProcId As Guid, Optional ByVal transaction As IDbTransaction = Nothing) As String
-            Return ProcedureSubfolder(manProcId, transaction, MoneyOperationsFolder)
+            Return ProcedureSubfolder(manProcId, transaction, True, MoneyOperationsFolder)
         End Function
 
         Public Shared Function GetPersonalPropertyFolderPath(ByVal manProcId As Guid) As String
-            Return ProcedureSubfolder(manProcId, Nothing, PersonalPropertyFolder)
+            Return ProcedureSubfolder(manProcId, Nothing, False, PersonalPropertyFolder)
         End Function
 
         Public Shared Function CreateElrolorMessageFolder(ByVal manProcId As Guid, Optional ByVal transaction As IDbTransaction = Nothing) As String
-            Return ProcedureSubfolder(manProcId, transaction, ElrolorMessagesFolder)
+            Return ProcedureSubfolder(manProcId, transaction, True, ElrolorMessagesFolder)
         End Function
 
 #End Region
@@ -191,12 +192,12 @@ Namespace BO
             If procedure IsNot Nothing Then managerId = procedure.manager_id
             Dim debtor As DeptorDS.DeptorRow = GetDebtor(deptorId, transaction)
             If debtor Is Nothing Then Throw New ArgumentException("Должник не найден в базе данных")
-            Return Created(Path.Combine(GetManagerFolderPath(managerId, transaction), NormalizeFilePath(If(debtor.IsnameNull(), deptorId.ToString(), debtor.name))))
+            Return Path.Combine(GetManagerFolderPath(managerId, transaction), NormalizeFilePath(If(debtor.IsnameNull(), deptorId.ToString(), debtor.name)))
         End Function
 
         ''' <summary>The folder of the documents of a debtor's spouse, in the debtor's folder.</summary>
         Public Shared Function GetSpouseFolderPath(ByVal debtorFolderPath As String, ByVal spouseId As Guid) As String
-            Return Created(Path.Combine(debtorFolderPath, spouseId.ToString()))
+            Return Path.Combine(debtorFolderPath, spouseId.ToString())
         End Function
 
         Public Shared Function GetSpouseFolderPath(ByVal deptorId As Guid, ByVal manProcId As Guid, ByVal spouseId As Guid, Optional ByVal transaction As IDbTransaction = Nothing) As String
@@ -230,7 +231,7 @@ Namespace BO
 #Region "Folders of the file store"
 
         Public Shared Function GetAccountApplicationFolderPath() As String
-            Return Created(Path.Combine(Root, AccountApplicationsFolder))
+            Return Path.Combine(Root, AccountApplicationsFolder)
         End Function
 
         Public Shared Function GetDataTransferLogsPath() As String

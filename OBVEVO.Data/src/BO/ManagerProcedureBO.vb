@@ -276,6 +276,44 @@ Namespace BO
             Return GetByManProcId(moved.manproc_id).ManagerProcedure(0)
         End Function
 
+        ''' <summary>
+        ''' Turns a citizen's property realization into a debt restructuring: the procedure row of
+        ''' the data set (already of the new type) is written over the stored one, its end and the
+        ''' close of its register cleared, and the procedure's folder renamed for the new type.
+        ''' When writing fails the folder is moved back; when that fails too,
+        ''' onFolderRestoreFailed gets the folder the files belong in and the one they are in.
+        ''' </summary>
+        Public Shared Sub MoveRIToRD(ByVal ds As ManagerProcedureDS, ByVal user As Object, ByVal onFolderRestoreFailed As Action(Of String, String))
+            Dim row As ManagerProcedureDS.ManagerProcedureRow = ds.ManagerProcedure.FirstOrDefault()
+            If row Is Nothing OrElse DBCommon.GetProcedureType(row.procedure_id) <> DBCommon.ManagerProcedureType.DebtRestructuring Then
+                Throw New ArgumentException("Процедура для перевода в реструктуризацию долгов не задана")
+            End If
+            Dim stored As ManagerProcedureDS.ManagerProcedureRow = GetByManProcId(row.manproc_id).ManagerProcedure(0)
+            Dim oldFolder As String = FileStorageBO.GetProcedureFolderPath(stored.manager_id, stored.deptor_id, stored.procedure_id)
+            Dim newFolder As String = FileStorageBO.ProcedureFolderPath(row.manager_id, row.deptor_id, row.procedure_id, False, Nothing)
+            row.Setprocedure_finishNull()
+            row.Setregistryclose_dateNull()
+            row.closed = False
+            Dim moved As Boolean = False
+            If Directory.Exists(oldFolder) AndAlso oldFolder <> newFolder Then
+                If Directory.Exists(newFolder) Then Throw New InvalidOperationException(String.Format("Папка ""{0}"" уже существует", newFolder))
+                Directory.Move(oldFolder, newFolder)
+                moved = True
+            End If
+            Try
+                BOQuery.InTransaction(Nothing, Sub(tr) Update(ds, tr))
+            Catch
+                If moved Then
+                    Try
+                        Directory.Move(newFolder, oldFolder)
+                    Catch
+                        If onFolderRestoreFailed IsNot Nothing Then onFolderRestoreFailed(oldFolder, newFolder)
+                    End Try
+                End If
+                Throw
+            End Try
+        End Sub
+
         ''' <summary>The procedures a procedure can move to, with the types the debtor has not had with the manager yet.</summary>
         Public Shared Function GetProceduresForMove(ByVal managerId As Guid, ByVal deptorId As Guid, ByVal procedureId As Guid) As List(Of ItemList)
             Dim systemType As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(procedureId)
@@ -328,6 +366,81 @@ Namespace BO
             "Building", "DataExchange", "DeptorsDebt", "DeptorsProperty", "CourtDocuments", "DocumentArchive", "Finanaliz", "ItemList",
             "ItemGroup", "PersonalItem", "MailAgreement", "MailIn", "MailOrder", "MailOther", "MailOut", "MailRegistry", "Logs",
             "ManagerProcedureTeam"}
+
+#End Region
+
+#Region "Duplicating"
+
+        ''' <summary>
+        ''' The tables whose rows a procedure hands on to the one it moves to, in the order they
+        ''' refer to each other, with the rows' key (Nothing where it keeps its key) and the
+        ''' condition (on @p0, the old procedure's id) that finds them.
+        ''' </summary>
+        Private Shared ReadOnly DuplicatedTables As String()() = {
+            ({"Building", "building_id", "manproc_id = @p0"}),
+            ({"ManagerProcedureTeam", "team_id", "manproc_id = @p0"}),
+            ({"CreditorRegistry", "registry_id", "manproc_id = @p0"}),
+            ({"CreditorClaim", "claim_id", "manproc_id = @p0"}),
+            ({"CreditorClaimHistory", "hist_id", "claim_id IN (SELECT claim_id FROM CreditorClaim WHERE manproc_id = @p0)"}),
+            ({"CreditorClaimPawn", "pawn_id", "claim_id IN (SELECT claim_id FROM CreditorClaim WHERE manproc_id = @p0)"}),
+            ({"ItemGroup", "group_id", "manproc_id = @p0"}),
+            ({"ItemList", Nothing, "manproc_id = @p0"}),
+            ({"ItemListCreditorClaim", Nothing, "claim_id IN (SELECT claim_id FROM CreditorClaim WHERE manproc_id = @p0)"}),
+            ({"DeptorsDebt", "ID", "manproc_id = @p0"}),
+            ({"DeptorsProperty", Nothing, "manproc_id = @p0"}),
+            ({"PersonalItem", "item_id", "manproc_id = @p0"})}
+
+        ''' <summary>Inserts the rows of a table as they are.</summary>
+        Private NotInheritable Class TableWriter
+            Inherits TableAdapterBase
+
+            Public Sub New(ByVal table As String, ByVal transaction As IDbTransaction)
+                MyBase.New(table, Nothing)
+                Me.Transaction = transaction
+            End Sub
+
+        End Class
+
+        ''' <summary>
+        ''' Copies what the procedure moved from kept (its registry of claims with their history
+        ''' and pledges, the estate and its groups, receivables, buildings, specialists) to the new
+        ''' procedure in one transaction: the copies get new ids, belong to the new procedure and
+        ''' refer to each other as the originals did.
+        ''' </summary>
+        Public Shared Sub DuplicateRelated(ByVal oldManProcId As Guid, ByVal newManProcId As Guid, ByVal newProcedure As ManagerProcedureDS.ManagerProcedureRow)
+            Dim ids As New Dictionary(Of Guid, Guid)
+            BOQuery.InTransaction(Nothing,
+                Sub(tr)
+                    Dim tables As New List(Of DataTable)
+                    For Each spec As String() In DuplicatedTables
+                        Dim table As New DataTable(spec(0))
+                        Call New BOQuery(tr).Fill(table, "SELECT * FROM " & spec(0) & " WHERE " & spec(2), oldManProcId)
+                        If spec(1) IsNot Nothing Then
+                            For Each row As DataRow In table.Rows
+                                Dim newId As Guid = Guid.NewGuid()
+                                ids(CType(row(spec(1)), Guid)) = newId
+                                row(spec(1)) = newId
+                            Next
+                        End If
+                        tables.Add(table)
+                    Next
+                    ids(oldManProcId) = newManProcId
+                    For Each table As DataTable In tables
+                        Dim guidColumns = table.Columns.Cast(Of DataColumn)().Where(Function(c) c.DataType Is GetType(Guid)).ToList()
+                        For Each row As DataRow In table.Rows
+                            For Each column As DataColumn In guidColumns
+                                Dim newId As Guid
+                                If Not row.IsNull(column) AndAlso ids.TryGetValue(CType(row(column), Guid), newId) Then row(column) = newId
+                            Next
+                        Next
+                        table.AcceptChanges()
+                        For Each row As DataRow In table.Rows
+                            row.SetAdded()
+                        Next
+                        Call New TableWriter(table.TableName, tr).Update(table)
+                    Next
+                End Sub)
+        End Sub
 
 #End Region
 
