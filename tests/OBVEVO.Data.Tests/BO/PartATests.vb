@@ -1,0 +1,245 @@
+Imports System.IO
+Imports Npgsql
+Imports OBVEVO.Common
+Imports OBVEVO.Data
+Imports OBVEVO.Data.BO
+Imports OBVEVO.Domain
+Imports OBVEVO.Domain.Logs
+
+''' <summary>
+''' The BOs of the managers, users, procedures and the file store on a PostgreSQL database made
+''' from Schema/ama-pg.sql (server from AMA_TEST_PGHOST/PORT/USER/PASSWORD, defaults
+''' localhost/5432/postgres/postgres), with the file store in a folder of its own.
+''' </summary>
+Public Class PartATests
+    Implements IDisposable
+
+    Private ReadOnly _database As String = "ama_test_" & Guid.NewGuid().ToString("N")
+    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "ama-bo-a-" & Guid.NewGuid().ToString("N"))
+
+    Private Shared Function Env(name As String, defaultValue As String) As String
+        Dim value = Environment.GetEnvironmentVariable(name)
+        Return If(String.IsNullOrEmpty(value), defaultValue, value)
+    End Function
+
+    Private Shared Function ConnectionString(database As String) As String
+        Return New NpgsqlConnectionStringBuilder() With {.Host = Env("AMA_TEST_PGHOST", "localhost"), .Port = Integer.Parse(Env("AMA_TEST_PGPORT", "5432")),
+            .Username = Env("AMA_TEST_PGUSER", "postgres"), .Password = Env("AMA_TEST_PGPASSWORD", "postgres"), .Database = database, .Pooling = False}.ToString()
+    End Function
+
+    Public Sub New()
+        Using server As New NpgsqlConnection(ConnectionString("postgres"))
+            server.Open()
+            Using command As New NpgsqlCommand("CREATE DATABASE " & _database, server)
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+        DB.g_Connection = New NpgsqlConnection(ConnectionString(_database))
+        DB.g_Connection.Open()
+        Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")))
+        ' The file store root comes from the program's settings file (FMPATH).
+        Dim settingsFolder = Path.Combine(_folder, "appdata", "EvvoTo", "AMA")
+        Directory.CreateDirectory(settingsFolder)
+        File.WriteAllText(Path.Combine(settingsFolder, "settings.config"),
+            "<?xml version=""1.0"" encoding=""utf-8""?><settings><DBTYPE>PG</DBTYPE><FMPATH>" & Path.Combine(_folder, "fm") & "</FMPATH></settings>")
+        Environment.SetEnvironmentVariable("APPDATA", Path.Combine(_folder, "appdata"))
+        Settings.Instance.Reload()
+    End Sub
+
+    Private Shared Sub Execute(sql As String)
+        Using command = DB.g_Connection.CreateCommand()
+            command.CommandText = sql
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Private Shared Function Scalar(sql As String) As Object
+        Using command = DB.g_Connection.CreateCommand()
+            command.CommandText = sql
+            Return command.ExecuteScalar()
+        End Using
+    End Function
+
+    Private Shared Function NewManager(lastName As String, firstName As String, middleName As String) As Guid
+        Dim ds As New ManagerDS()
+        Dim row = ManagerBO.NewManagerRow(ds)
+        row.lastname = lastName
+        row.firstname = firstName
+        row.middlename = middleName
+        ds.Manager.AddManagerRow(row)
+        Return ManagerBO.CreateEnterprise(ds)
+    End Function
+
+    Private Shared Function NewProcedure(managerId As Guid, debtorName As String, type As DBCommon.ManagerProcedureType, Optional closed As Boolean = False) As ManagerProcedureDS.ManagerProcedureRow
+        Dim debtors As New DeptorDS()
+        Dim debtor = DeptorBO.NewDeptorRow(debtors)
+        debtor.name = debtorName
+        debtors.Deptor.AddDeptorRow(debtor)
+        Dim ds As New ManagerProcedureDS()
+        Dim row = ManagerProcedureBO.NewManagerProcedureRow(ds)
+        row.manager_id = managerId
+        row.deptor_id = DeptorBO.Create(debtors)
+        row.procedure_id = DBCommon.GetGuid(type)
+        row.procedure_start = New Date(2024, 3, 1)
+        row.closed = closed
+        ds.ManagerProcedure.AddManagerProcedureRow(row)
+        Return ManagerProcedureBO.GetByManProcId(ManagerProcedureBO.Create(ds, Nothing)).ManagerProcedure(0)
+    End Function
+
+    <Fact>
+    Public Sub SystemTableKeepsTheVersionAndAddsOrChangesKeys()
+        Assert.Equal(DBCommon.GetDBMasterVersion(), SystemBO.GetSystemTableValue("VERSION"))
+        Assert.Equal("", SystemBO.GetSystemTableValue("PATHBACKUP"))
+
+        SystemBO.SetSystemTableValue("PATHBACKUP", "/backup/a")
+        SystemBO.SetSystemTableValue("PATHBACKUP", "/backup/b")
+
+        Assert.Equal("/backup/b", SystemBO.GetSystemTableValue("PATHBACKUP", DB.g_Connection))
+    End Sub
+
+    <Fact>
+    Public Sub UserSignsInWithLoginAndHashAndIsListedByWhetherHeHasAManager()
+        Dim managerId = NewManager("Петров", "Пётр", "Петрович")
+        For Each user In {("petrov", managerId), ("group", Guid.Empty)}
+            Dim ds As New UserDS()
+            Dim row = UserBO.NewContactRow(ds)
+            row.login = user.Item1
+            row.password = "hash-" & user.Item1
+            If user.Item2 <> Guid.Empty Then row.manager_id = user.Item2
+            ds.User.AddUserRow(row)
+            UserBO.Create(ds)
+        Next
+
+        Assert.True(UserBO.IsValidLoginPassword("petrov", "hash-petrov"))
+        Assert.False(UserBO.IsValidLoginPassword("petrov", "hash-group"))
+        Assert.False(UserBO.IsValidLoginPassword("nobody", "hash-petrov"))
+        Assert.Equal({"petrov"}, UserBO.GetProUsers().User.Select(Function(u) u.login))
+        Assert.Equal({"group"}, UserBO.GetEnterpriseUsers().User.Select(Function(u) u.login))
+        Assert.Equal(managerId, UserBO.GetByLogin("petrov").User.Single().manager_id)
+    End Sub
+
+    <Fact>
+    Public Sub ManagersProceduresAreListedWithTheirDebtorsAndOnlyOpenOnesWhenAsked()
+        Dim managerId = NewManager("Петров", "Пётр", "Петрович")
+        Dim other = NewManager("Сидоров", "Семён", "Семёнович")
+        Dim open = NewProcedure(managerId, "ООО ""Ромашка""", DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        NewProcedure(managerId, "ООО ""Лютик""", DBCommon.ManagerProcedureType.ObservationNew, closed:=True)
+        NewProcedure(other, "ООО ""Василёк""", DBCommon.ManagerProcedureType.ObservationNew)
+
+        Dim listed = ViewManagerProcedureListBO.GetManagerProcedureListByManager(False, managerId).ViewManagerProcedureList.Single()
+        Assert.Equal(open.manproc_id, listed.manproc_id)
+        Assert.Equal("ООО ""Ромашка""", listed.d_name)
+        Assert.Equal("Конкурсное производство", listed.procedure_type_name)
+        Assert.Equal(2, ViewManagerProcedureListBO.GetManagerProcedureListByManager(True, managerId).ViewManagerProcedureList.Count)
+        Assert.Equal(3, ViewManagerProcedureListBO.GetManagerProcedureList(True).ViewManagerProcedureList.Count)
+        Assert.Equal(open.manproc_id, ManagerProcedureBO.GetManProcID(managerId, open.procedure_id, open.deptor_id))
+        Assert.Equal(Guid.Empty, ManagerProcedureBO.GetManProcID(other, open.procedure_id, open.deptor_id))
+        Assert.Equal("Петров П.П.", ManagerBO.GetManagerName(managerId, True))
+        Assert.Equal("П.П. Петров", ManagerBO.GetManagerName(managerId, True, Nothing, True))
+    End Sub
+
+    <Fact>
+    Public Sub ProcedureFolderIsNamedAfterManagerDebtorAndTypeAndMovesToTheArchiveWhenClosed()
+        Dim managerId = NewManager("Петров", "Пётр", "Петрович")
+        Dim procedure = NewProcedure(managerId, "ООО «Ромашка»", DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim openFolder = Path.Combine(_folder, "fm", "Документы Петров ПП", "ООО Ромашка, КП")
+
+        Assert.Equal(openFolder, FileStorageBO.GetProcedureFolderPath(procedure.manproc_id))
+        Dim outgoing = FileStorageBO.CreateCorespondenceFolder(procedure.manproc_id)
+        File.WriteAllText(Path.Combine(outgoing, "letter.txt"), "text")
+
+        ManagerProcedureBO.CloseProcedure(managerId, procedure.procedure_id, procedure.deptor_id, True)
+
+        Dim archived = Path.Combine(_folder, "fm", "Документы Петров ПП", "Архив", "ООО Ромашка, КП")
+        Assert.Equal(archived, FileStorageBO.GetFolderByManProcId(procedure.manproc_id))
+        Assert.True(File.Exists(Path.Combine(archived, "Корреспонденция", "letter.txt")))
+        Assert.False(Directory.Exists(openFolder))
+        Assert.True(ManagerProcedureBO.GetByManProcId(procedure.manproc_id).ManagerProcedure(0).closed)
+    End Sub
+
+    <Fact>
+    Public Sub ProcedureMovedToTakesItsClaimsAlongAndADeletedOneLeavesNothingBehind()
+        Dim managerId = NewManager("Петров", "Пётр", "Петрович")
+        Dim source = NewProcedure(managerId, "ООО ""Ромашка""", DBCommon.ManagerProcedureType.ObservationNew)
+        Dim registryId = Guid.NewGuid()
+        Execute("INSERT INTO CreditorRegistry (registry_id, manproc_id) VALUES ('" & registryId.ToString() & "', '" & source.manproc_id.ToString() & "')")
+        Execute("INSERT INTO CreditorClaim (claim_id, manproc_id, registry_id, claim_sum) VALUES ('" & Guid.NewGuid().ToString() & "', '" & source.manproc_id.ToString() & "', '" & registryId.ToString() & "', 1500)")
+
+        Dim moved = ManagerProcedureBO.Move(managerId, source.procedure_id, source.deptor_id, DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew))
+        ManagerProcedureBO.DuplicateRelated(source.manproc_id, moved.manproc_id, moved)
+
+        Assert.Equal("КП", moved.p_shortname)
+        Dim copied = CreditorClaimBO.GetAllByManProcId(moved.manproc_id).CreditorClaim.Single()
+        Assert.Equal(1500D, copied.claim_sum)
+        Assert.NotEqual(registryId, copied.registry_id)
+        Assert.Equal(moved.manproc_id, Scalar("SELECT manproc_id FROM CreditorRegistry WHERE registry_id = '" & copied.registry_id.ToString() & "'"))
+
+        ManagerProcedureBO.CascadeDelete(managerId, source.procedure_id, source.deptor_id)
+
+        Assert.Empty(ManagerProcedureBO.GetByManProcId(source.manproc_id).ManagerProcedure)
+        Assert.Empty(CreditorClaimBO.GetAllByManProcId(source.manproc_id).CreditorClaim)
+        Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM CreditorRegistry WHERE manproc_id = '" & source.manproc_id.ToString() & "'"))
+        Assert.Single(CreditorClaimBO.GetAllByManProcId(moved.manproc_id).CreditorClaim)
+    End Sub
+
+    <Fact>
+    Public Sub ActionDeadlineCountsFromTheProcedureDateUnlessTheUserSetIt()
+        Dim managerId = NewManager("Петров", "Пётр", "Петрович")
+        Dim procedure = NewProcedure(managerId, "ООО ""Ромашка""", DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim calendarDays = Guid.NewGuid()
+        Dim workDays = Guid.NewGuid()
+        ' The procedure starts on Friday 1 March 2024.
+        Execute("INSERT INTO ActionList (action_id, procedure_id, name, deadline, from_date, skip_months, skip_days, work_days, priority) VALUES " &
+                "('" & calendarDays.ToString() & "', '" & procedure.procedure_id.ToString() & "', 'Публикация', 1, 'procedure_start', '1', 10, 'false', 1), " &
+                "('" & workDays.ToString() & "', '" & procedure.procedure_id.ToString() & "', 'Уведомление', 1, 'procedure_start', '0', 3, 'true', 2)")
+        Execute("INSERT INTO ActionStatus (action_id, manproc_id, deadline_modified, planned_date) VALUES ('" & workDays.ToString() & "', '" & procedure.manproc_id.ToString() & "', false, '2024-03-20')")
+
+        Dim actions = ViewMngProcActionBO.GetById(managerId, procedure.procedure_id, procedure.deptor_id).ViewMngProcAction
+        Dim description As String = Nothing
+        Assert.Equal("11.04.2024", ViewMngProcActionBO.GetActionDeadline(actions.Single(Function(a) a.action_id = calendarDays), procedure, description))
+        Assert.Equal("Не позднее 1 мес. 10 дн. с даты введения процедуры", description)
+        Dim notice = ViewMngProcActionBO.GetOneById(managerId, procedure.procedure_id, procedure.deptor_id, workDays).ViewMngProcAction.Single()
+        Assert.Equal("06.03.2024", ViewMngProcActionBO.GetActionDeadline(notice, procedure, description))
+
+        Execute("UPDATE ActionStatus SET deadline_modified = true WHERE action_id = '" & workDays.ToString() & "'")
+        notice = ViewMngProcActionBO.GetOneById(managerId, procedure.procedure_id, procedure.deptor_id, workDays).ViewMngProcAction.Single()
+        Assert.Equal("20.03.2024", ViewMngProcActionBO.GetActionDeadline(notice, procedure, description))
+        Assert.Equal("06.03.2024", ViewMngProcActionBO.GetDeadlineAuto(notice, procedure))
+    End Sub
+
+    <Fact>
+    Public Sub JournalIsFilteredByAuthorAndSectionAndReadPageByPage()
+        Dim managerId = NewManager("Петров", "Пётр", "Петрович")
+        Dim procedure = NewProcedure(managerId, "ООО ""Ромашка""", DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim users As New UserDS()
+        Dim user = UserBO.NewContactRow(users)
+        user.login = "petrov"
+        users.User.AddUserRow(user)
+        UserBO.Create(users)
+        For i = 1 To 3
+            LogsController.AddInfoToLogAboutGenerationDocument(procedure.manproc_id, user.user_id, "Отчёт " & i, "/fm/report" & i & ".docx")
+        Next
+        LogsController.RecordNewLogInfo(procedure.manproc_id, Guid.Empty, Domain.Logs.ActionType.DeleteRecord, Domain.Logs.SectionType.Contacts, "Контрагент", "Contact", Guid.NewGuid())
+
+        Dim filter As New GARTARO.Domain.UserActionLogFilter() With {.AuthorUsername = "petrov", .SortBy = GARTARO.Domain.UserActionLogSortBy.Description}
+        Assert.Equal(3, LogsBO.GetLogRowsCount(filter))
+        Dim secondPage = LogsBO.GetLogsByPage(2, 2, filter).Logs.Single()
+        Assert.Equal("Отчёт 3", secondPage.description)
+        Assert.Equal("ООО ""Ромашка"", КП", secondPage._procedure_name)
+        Dim info = LogsController.GetLogInfo(secondPage)
+        Assert.Equal(Domain.Logs.ActionType.GenerateDocument, info.ActionType)
+        Assert.Equal("/fm/report3.docx", info.FilePath)
+        Assert.Equal(1, LogsBO.GetLogRowsCount(New GARTARO.Domain.UserActionLogFilter() With {.NameSection = Domain.Logs.SectionType.Contacts.GetDatabaseValue()}))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DB.CloseDatabaseConnection()
+        Using server As New NpgsqlConnection(ConnectionString("postgres"))
+            server.Open()
+            Using command As New NpgsqlCommand("DROP DATABASE IF EXISTS " & _database & " WITH (FORCE)", server)
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+        If Directory.Exists(_folder) Then Directory.Delete(_folder, True)
+    End Sub
+End Class
