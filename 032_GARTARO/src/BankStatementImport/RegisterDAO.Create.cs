@@ -257,7 +257,7 @@ namespace BankStatementImport
                     // Only the property-realisation procedure for individuals gets a real
                     // appointment ground. Every other type stores -1, which this code uses as "no
                     // ground".
-                    if (courtProcedure.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Реализация_имущества_ФЛ))
+                    if (courtProcedure.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
                     {
                         Common.AddTypedParameter(command, "@appointFoundation", DbType.Int16, (short)courtProcedure.BeginFoundationType);
                     }
@@ -270,7 +270,7 @@ namespace BankStatementImport
                     Common.AddTypedParameter(command, "@manproc_id", DbType.Guid, courtProcedure.ManProcId);
                     // For property realisation the deceased ground and dates mirror the begin
                     // ground, DateResolution and OrderDate. For other types they are -1 and NULL.
-                    if (courtProcedure.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.Реализация_имущества_ФЛ))
+                    if (courtProcedure.ProcedureType == DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
                     {
                         Common.AddTypedParameter(command, "@deceased_foundation", DbType.Int16, (short)courtProcedure.BeginFoundationType);
                         if (string.IsNullOrEmpty(courtProcedure.DateResolution))
@@ -285,7 +285,7 @@ namespace BankStatementImport
                         // The appeal court name is stored only when the ground is an appeal
                         // decision. A null name becomes an empty string, so these court columns
                         // never receive NULL.
-                        if (courtProcedure.BeginFoundationType == DocumentOnInproductionProcedure.AppealCourtDecision) {
+                        if (courtProcedure.BeginFoundationType == OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) {
                             Common.AddTypedParameter(command, "@begin_foundation_court", DbType.String, string.IsNullOrEmpty(courtProcedure.AppealCourt) ? string.Empty : courtProcedure.AppealCourt);
                             Common.AddTypedParameter(command, "@appoint_foundation_court", DbType.String, string.IsNullOrEmpty(courtProcedure.AppealCourt) ? string.Empty : courtProcedure.AppealCourt);
                             Common.AddTypedParameter(command, "@deceased_foundation_court", DbType.String, string.IsNullOrEmpty(courtProcedure.AppealCourt) ? string.Empty : courtProcedure.AppealCourt);
@@ -300,7 +300,7 @@ namespace BankStatementImport
                         Common.AddTypedParameter(command, "@deceased_foundation", DbType.Int16, (short)-1);
                         Common.AddParameter(command, "@deceased_resolution_date", DBNull.Value);
                         Common.AddParameter(command, "@deceased_foundation_date", DBNull.Value);
-                        if (courtProcedure.BeginFoundationType == DocumentOnInproductionProcedure.AppealCourtDecision)
+                        if (courtProcedure.BeginFoundationType == OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution)
                         {
                             Common.AddTypedParameter(command, "@begin_foundation_court", DbType.String, string.IsNullOrEmpty(courtProcedure.AppealCourt) ? string.Empty : courtProcedure.AppealCourt);
                         }

@@ -49,23 +49,23 @@ Public Class CalendarActionHandler
             {10379, New RequestTypeEnum() {RequestTypeEnum.SB}},
             {10608, New RequestTypeEnum() {RequestTypeEnum.SB}},
             {10609, New RequestTypeEnum() {RequestTypeEnum.SB}},
-            {10404, New RequestTypeEnum() {RequestTypeEnum.EgrulNew}},
-            {10382, New RequestTypeEnum() {RequestTypeEnum.EgrulNew}},
+            {10404, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.EGRUL}},
+            {10382, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.EGRUL}},
             {10384, New RequestTypeEnum() {RequestTypeEnum.Egrip}},
             {10405, New RequestTypeEnum() {RequestTypeEnum.Egrip}},
             {10406, New RequestTypeEnum() {RequestTypeEnum.Rosniidm}},
             {10396, New RequestTypeEnum() {RequestTypeEnum.Rosniidm}},
             {10448, New RequestTypeEnum() {RequestTypeEnum.ZhilisheFL}},
             {10441, New RequestTypeEnum() {RequestTypeEnum.ZhilisheFL}},
-            {10385, New RequestTypeEnum() {RequestTypeEnum.AutoGIBDD}},
-            {10407, New RequestTypeEnum() {RequestTypeEnum.AutoGIBDD}},
+            {10385, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.Transport}},
+            {10407, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.Transport}},
             {10386, New RequestTypeEnum() {RequestTypeEnum.Kommersant}},
             {10408, New RequestTypeEnum() {RequestTypeEnum.Kommersant}},
             {10015, New RequestTypeEnum() {RequestTypeEnum.ReqForma1}},
             {10014, New RequestTypeEnum() {RequestTypeEnum.ReqForma1}},
-            {10026, New RequestTypeEnum() {RequestTypeEnum.BKI}},
-            {10149, New RequestTypeEnum() {RequestTypeEnum.BKI}},
-            {317, New RequestTypeEnum() {RequestTypeEnum.BKI}},
+            {10026, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.BKI}},
+            {10149, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.BKI}},
+            {317, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.BKI}},
             {10017, New RequestTypeEnum() {RequestTypeEnum.Egrip}},
             {10140, New RequestTypeEnum() {RequestTypeEnum.Egrip}},
             {308, New RequestTypeEnum() {RequestTypeEnum.Egrip}},
@@ -74,12 +74,12 @@ Public Class CalendarActionHandler
             {10028, New RequestTypeEnum() {RequestTypeEnum.Snils}},
             {10144, New RequestTypeEnum() {RequestTypeEnum.Snils}},
             {312, New RequestTypeEnum() {RequestTypeEnum.Snils}},
-            {10020, New RequestTypeEnum() {RequestTypeEnum.Zags}},
-            {10147, New RequestTypeEnum() {RequestTypeEnum.Zags}},
-            {315, New RequestTypeEnum() {RequestTypeEnum.Zags}},
-            {10018, New RequestTypeEnum() {RequestTypeEnum.AutoGIBDD}},
-            {10142, New RequestTypeEnum() {RequestTypeEnum.AutoGIBDD}},
-            {310, New RequestTypeEnum() {RequestTypeEnum.AutoGIBDD}},
+            {10020, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.RegistryOffice}},
+            {10147, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.RegistryOffice}},
+            {315, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.RegistryOffice}},
+            {10018, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.Transport}},
+            {10142, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.Transport}},
+            {310, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.Transport}},
             {10024, New RequestTypeEnum() {RequestTypeEnum.Kommersant}},
             {10146, New RequestTypeEnum() {RequestTypeEnum.Kommersant}},
             {314, New RequestTypeEnum() {RequestTypeEnum.Kommersant}},
@@ -95,13 +95,13 @@ Public Class CalendarActionHandler
             {10449, New RequestTypeEnum() {RequestTypeEnum.ZhilisheFL}},
             {10034, New RequestTypeEnum() {RequestTypeEnum.Snils}},
             {10117, New RequestTypeEnum() {RequestTypeEnum.Snils}},
-            {10036, New RequestTypeEnum() {RequestTypeEnum.AutoGIBDD}},
-            {10121, New RequestTypeEnum() {RequestTypeEnum.AutoGIBDD}},
+            {10036, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.Transport}},
+            {10121, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.Transport}},
             {10038, New RequestTypeEnum() {RequestTypeEnum.Kommersant}},
             {256, New RequestTypeEnum() {RequestTypeEnum.Kommersant}},
             {10119, New RequestTypeEnum() {RequestTypeEnum.Kommersant}},
-            {10035, New RequestTypeEnum() {RequestTypeEnum.EgrulNew}},
-            {253, New RequestTypeEnum() {RequestTypeEnum.EgrulNew}},
+            {10035, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.EGRUL}},
+            {253, New RequestTypeEnum() {OBVEVO.Domain.PacketRequest.RequestTypeEnum.EGRUL}},
             {10033, New RequestTypeEnum() {RequestTypeEnum.Snils}},
             {10116, New RequestTypeEnum() {RequestTypeEnum.Snils}},
             {10005, New RequestTypeEnum(0) {}},
@@ -137,7 +137,7 @@ Public Class CalendarActionHandler
         If WorkersForAnalyzeNoCovered.Contains(workId) Then
             ' For ZPPBP and VZ procedures, control falls through to the checks below. None of
             ' these ids appears in the other lists, so the call then returns False.
-            If Not cal_group_title.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ZPPBP)) AndAlso Not cal_group_title.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.VZ)) Then
+            If Not cal_group_title.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) AndAlso Not cal_group_title.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)) Then
                 Dim frmAccounts As New DebtorForm(cal_group_title.ManProcId)
                 frmAccounts.tabProps.SelectedTab = frmAccounts.tabAccount
                 ' The hint is raised from Shown so that it appears over the visible accounts form
@@ -207,7 +207,7 @@ Public Class CalendarActionHandler
             Dim man_proc_type As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(cal_group_title.ProcedureID, Nothing)
             ' RDG, RIG and ZPPSDFL get the mass report preview. All other procedure types get the
             ' single report preview.
-            If (man_proc_type = DBCommon.ManagerProcedureType.RDG) OrElse (man_proc_type = DBCommon.ManagerProcedureType.RIG) OrElse (man_proc_type = DBCommon.ManagerProcedureType.ZPPSDFL) Then
+            If (man_proc_type = DBCommon.ManagerProcedureType.DebtRestructuring) OrElse (man_proc_type = DBCommon.ManagerProcedureType.PropertyRealization) OrElse (man_proc_type = DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                 ReportPreviewLauncher.PreviewMassReport(cal_group_title.ManProcId, cal_group_title.ProcedureID, cal_group_title.MainForm, False)
             Else
                 ReportPreviewLauncher.PreviewReport(cal_group_title.ManProcId, cal_group_title.ProcedureID, cal_group_title.MainForm)

@@ -140,7 +140,7 @@ CREATE TABLE AccountTransaction (
     is_outcome_on_procedure boolean,
     merge_id uuid,
     notes text,
-    outcome_is_confirmed boolean,
+    outcome_is_confirmed boolean DEFAULT false,
     payer text,
     payer_inn text,
     payment_basing text,
@@ -304,7 +304,7 @@ CREATE TABLE AssemblyRepresentative (
     party_name text,
     passport text,
     repr_id uuid NOT NULL,
-    status integer,
+    status integer DEFAULT 0,
     PRIMARY KEY (repr_id)
 );
 
@@ -384,7 +384,7 @@ CREATE TABLE CreditorRegistry (
     creditor_bank_name text,
     creditor_bank_requisites text,
     creditor_bank_schet text,
-    creditor_no text,
+    creditor_no integer,
     date_in timestamp,
     director text,
     is_moved boolean,
@@ -407,19 +407,19 @@ CREATE TABLE CreditorClaim (
     building_id uuid,
     building_info text,
     building_premise_info text,
-    building_rest numeric,
-    building_sum numeric,
-    canvote boolean,
+    building_rest numeric DEFAULT 0,
+    building_sum numeric DEFAULT 0,
+    canvote boolean DEFAULT true,
     casebook_doc_id uuid,
     claim text,
     claim_date timestamp,
     claim_group_id uuid,
     claim_guid text,
-    claim_is_note_vote boolean,
+    claim_is_note_vote boolean DEFAULT false,
     claim_kdl_id uuid,
     claim_no integer,
     claim_ref_id uuid,
-    claim_sum numeric,
+    claim_sum numeric DEFAULT 0,
     comment text,
     commitment text,
     commitment_id uuid,
@@ -440,11 +440,11 @@ CREATE TABLE CreditorClaim (
     dont_take_in_mass_repayment boolean,
     exclude_date timestamp,
     exclude_reason text,
-    include boolean,
-    is_archive boolean,
+    include boolean DEFAULT true,
+    is_archive boolean DEFAULT false,
     is_claim_statement boolean,
     is_denied boolean,
-    is_mortgaged_property boolean,
+    is_mortgaged_property boolean DEFAULT false,
     man_proc_team_id uuid,
     manproc_id uuid,
     next_id uuid,
@@ -485,7 +485,7 @@ CREATE TABLE CreditorClaimHistory (
     percent numeric,
     reg_date timestamp,
     root_id uuid,
-    sum_paid numeric,
+    sum_paid numeric DEFAULT 0,
     sum_rest numeric,
     PRIMARY KEY (hist_id)
 );
@@ -627,7 +627,7 @@ CREATE TABLE DataExchangeLog (
 CREATE TABLE Commitment (
     commitment_id uuid NOT NULL,
     commitment_name text,
-    non_voting boolean,
+    non_voting boolean DEFAULT false,
     PRIMARY KEY (commitment_id)
 );
 CREATE TABLE DebtorBankCard (
@@ -1055,31 +1055,31 @@ CREATE TABLE FinanalizData (
 CREATE TABLE ItemGroup (
     g_id uuid,
     group_id uuid NOT NULL,
-    group_type integer,
+    group_type integer DEFAULT 0,
     id uuid,
-    is_personal_property_group boolean,
-    iscustom boolean,
-    kind integer,
+    is_personal_property_group boolean DEFAULT false,
+    iscustom boolean DEFAULT false,
+    kind integer DEFAULT 0,
     manproc_id uuid,
     name text,
     parent_group_id uuid,
     report_order_by integer,
-    showall boolean,
+    showall boolean DEFAULT false,
     PRIMARY KEY (group_id)
 );
 CREATE TABLE ItemList (
     date_sold timestamp,
     group_id uuid NOT NULL,
-    has_pinned_file boolean,
+    has_pinned_file boolean DEFAULT false,
     inventory_report text,
     is_canceled boolean,
-    is_personal boolean,
-    is_write_off boolean,
-    item_deposit boolean,
-    item_exclude boolean,
+    is_personal boolean DEFAULT false,
+    is_write_off boolean DEFAULT false,
+    item_deposit boolean DEFAULT false,
+    item_exclude boolean DEFAULT false,
     item_id uuid NOT NULL,
     item_number integer,
-    item_sold boolean,
+    item_sold boolean DEFAULT false,
     item_sum double precision,
     json text,
     manproc_id uuid NOT NULL,
@@ -1092,7 +1092,7 @@ CREATE TABLE ItemList (
     report_string text,
     sold_contract_number text,
     tag integer,
-    at_balance boolean,
+    at_balance boolean DEFAULT false,
     at_dm_for_bidding boolean,
     author uuid,
     bank uuid,
@@ -1105,11 +1105,11 @@ CREATE TABLE ItemList (
     g_iscustom boolean,
     g_name text,
     inventory_number text,
-    is_available boolean,
-    is_sale_paid boolean,
+    is_available boolean DEFAULT true,
+    is_sale_paid boolean DEFAULT false,
     made_year integer,
     method_implementation text,
-    owned_by_mortgagee boolean,
+    owned_by_mortgagee boolean DEFAULT false,
     owned_by_price numeric,
     owned_by_reason text,
     quantity double precision,
@@ -1432,6 +1432,138 @@ CREATE TABLE Suggestion (
     suggestion_text text
 );
 
+
+-- ===== DBCommon reference tables: ItemGroup (DBCommon.SystemItemGroups, SystemPersonalItemGroups) =====
+-- The system groups of the estate; 00000016-0000001D are also the citizen's property groups.
+INSERT INTO ItemGroup (group_id, name, iscustom, is_personal_property_group) VALUES
+    ('00000001-0000-0000-0000-000000000000', 'ShowAll', false, false),
+    ('00000002-0000-0000-0000-000000000000', 'Здания', false, false),
+    ('00000003-0000-0000-0000-000000000000', 'Сооружения', false, false),
+    ('00000004-0000-0000-0000-000000000000', 'Транспортные средства', false, false),
+    ('00000005-0000-0000-0000-000000000000', 'Машины и оборудование', false, false),
+    ('00000006-0000-0000-0000-000000000000', 'Прочие', false, false),
+    ('00000007-0000-0000-0000-000000000000', 'Нематериальные активы', false, false),
+    ('00000008-0000-0000-0000-000000000000', 'Долгосрочные финансовые вложения', false, false),
+    ('00000009-0000-0000-0000-000000000000', 'Запасы', false, false),
+    ('0000000a-0000-0000-0000-000000000000', 'Краткосрочные финансовые вложения', false, false),
+    ('0000000b-0000-0000-0000-000000000000', 'НДС (Налог на добавленную стоимость)', false, false),
+    ('0000000c-0000-0000-0000-000000000000', 'Денежные средства', false, false),
+    ('0000000d-0000-0000-0000-000000000000', 'Незавершенное строительство', false, false),
+    ('0000000e-0000-0000-0000-000000000000', 'Незавершенное производство', false, false),
+    ('0000000f-0000-0000-0000-000000000000', 'Дебиторская задолженность', false, false),
+    ('00000010-0000-0000-0000-000000000000', 'Основные средства', false, false),
+    ('00000011-0000-0000-0000-000000000000', 'Прочие оборотные активы', false, false),
+    ('00000012-0000-0000-0000-000000000000', 'Готовая продукция', false, false),
+    ('00000013-0000-0000-0000-000000000000', 'Прочие внеоборотные активы', false, false),
+    ('00000014-0000-0000-0000-000000000000', 'Земельный участок', false, false),
+    ('00000015-0000-0000-0000-000000000000', 'Изолированное помещение', false, false),
+    ('00000016-0000-0000-0000-000000000000', 'Недвижимое имущество', false, true),
+    ('00000017-0000-0000-0000-000000000000', 'Движимое имущество', false, true),
+    ('00000018-0000-0000-0000-000000000000', 'Денежные средства', false, true),
+    ('00000019-0000-0000-0000-000000000000', 'Акции и иное участие в коммерческих организациях', false, true),
+    ('0000001a-0000-0000-0000-000000000000', 'Иные ценные бумаги', false, true),
+    ('0000001b-0000-0000-0000-000000000000', 'Ценное имущество', false, true),
+    ('0000001c-0000-0000-0000-000000000000', 'Дебиторская задолженность', false, true),
+    ('0000001d-0000-0000-0000-000000000000', 'Исключительные права на результаты интеллектуальной деятельности и приравненные к ним средства индивидуализации', false, true);
+
+-- ===== GARTARO monitoring, EFRSB, procedure status, background tasks, mail marks, task robot =====
+-- Tables of the GARTARO parts' own DAOs and DataSets (columns as their SQL and the EfrsbDemandDS
+-- schema use them).
+
+-- Completion result of a procedure (064 ProcedureStatusDAO); its status is ManagerProcedure.procedure_status.
+CREATE TABLE ManagerProcedureFinish (
+    manproc_id uuid PRIMARY KEY,
+    court_act text,
+    court_date timestamp,
+    court_name text,
+    resolution_date timestamp,
+    release_type text,
+    release_text text,
+    definition_type text
+);
+
+-- EFRSB publications a procedure needs or has (091 EfrsbDemandDAO, GARTARO.EFRSB.DB.Datasets.EfrsbDemandDS).
+CREATE TABLE EfrsbDemand (
+    id uuid PRIMARY KEY,
+    manager_procedure_id uuid,
+    item_id uuid,
+    debtor_id uuid,
+    message_number varchar(50),
+    message_date timestamp,
+    message_efrsb_identity uuid,
+    message_type smallint,
+    message_arbitral_decree_type smallint,
+    date_need_occurrence timestamp,
+    date_estimated timestamp,
+    item_type smallint
+);
+
+-- Queue of the background-tasks console (090 BackgroundTasksDAO).
+CREATE TABLE BackgroundTasks (
+    id uuid PRIMARY KEY,
+    author_id uuid,
+    task_number integer,
+    task_date_start timestamp,
+    task_date_finish timestamp,
+    task_date_last_update timestamp,
+    task_planned_completion_time integer,
+    task_current_status smallint,
+    task_operation_type smallint,
+    task_operation_json text,
+    task_details_log_json text
+);
+
+-- Marks of incoming mail (088 MailMarkDAO): fixed slots that the user names and colours; MailIn.code_mark points at one.
+CREATE TABLE MailMark (
+    code_number smallint PRIMARY KEY,
+    name text,
+    color_code text
+);
+INSERT INTO MailMark (code_number) VALUES (1), (2), (3), (4), (5), (6), (7), (8);
+
+-- Roles of users in project groups (043: groups the current user has no access to).
+CREATE TABLE ProjectGroupUserRole (
+    project_group_id integer,
+    user_id uuid,
+    role_id integer
+);
+
+-- EFRSB messages loaded for a debtor (126 task robot).
+CREATE TABLE ElrolorMessages (
+    debtor_id uuid,
+    revision integer,
+    body text,
+    publish_date timestamp,
+    message_type text,
+    message_number text
+);
+
+-- ===== Creditors' claims registry (read by the GARTARO current-claims, meetings and property parts) =====
+-- One registry entry per creditor and queue of a procedure; claims hang under it, payments under
+-- the claims. queue: 1-3 register queues (part 1 secured, 2 unsecured), 4x/50 claims that do not
+-- vote, 10/100 builders' claims, 11-15 current (post-petition) claims of queues 1-5.
+
+-- Kinds of claims (commitment_id of a claim); non_voting kinds give no vote at meetings.
+-- Commitment stands above: its further columns.
+ALTER TABLE Commitment ADD COLUMN IF NOT EXISTS name varchar(255);
+
+-- A claim; a changed claim is a new row (prev_id/next_id, root_id = the first row's claim_id).
+
+-- Payments on a claim; outcome_id is the money transaction that paid it.
+
+-- Money transactions of the procedure, as far as the claim payments read them.
+-- AccountTransaction stands above: its further columns.
+ALTER TABLE AccountTransaction ADD COLUMN IF NOT EXISTS manproc_id uuid;
+
+-- Creditors' representatives at meetings.
+-- AssemblyRepresentative stands above: its further columns.
+ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS debtor_id uuid;
+ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS creditor_contact_id uuid;
+
+-- ===== Estate: item groups and items (personal property of a debtor-citizen: is_personal rows) =====
+
+
+-- Items pledged for claims.
 
 -- ===== BO part A: managers, users, procedures =================================================
 -- When the user last switched to a procedure (ManagerProcedureBO.UpdateAMAProcedureSwitchDate;

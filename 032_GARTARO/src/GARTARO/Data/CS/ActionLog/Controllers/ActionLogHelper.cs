@@ -67,7 +67,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             // user subgroup, so it is looked up to find its system parent type and its own name.
             SystemItemGroups currentType = DBCommon.GetItemGroup(itemRow.group_id);
             string currentGroupDescript = string.Empty;
-            if (currentType == SystemItemGroups.NONE)
+            if (currentType == SystemItemGroups.None)
             {
                 ItemGroupDS groupInfo = ItemGroupBO.GetById(itemRow.group_id);
                 // If the subgroup row is not found, the type stays NONE and the description falls
@@ -116,7 +116,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             AssetsTag assetsTag;
             // The tag column is converted through its string form. A value that does not parse, or
             // NONE, yields no subgroup line.
-            if (Enum.TryParse(itemRow.tag.ToString(), out assetsTag) && assetsTag != AssetsTag.NONE)
+            if (Enum.TryParse(itemRow.tag.ToString(), out assetsTag) && assetsTag != AssetsTag.None)
             {
                 LogDescriptionHelper.AppendSeparated(sb, "Подгруппа: {0}", CodeAndDescriptionAttribute.GetDescription(assetsTag));
             }
@@ -270,7 +270,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             // once for each row.
             SystemItemGroups currentType = DBCommon.GetItemGroup(itemRow.group_id);
             string currentGroupDescript = string.Empty;
-            if (currentType == SystemItemGroups.NONE)
+            if (currentType == SystemItemGroups.None)
             {
                 ItemGroupDS groupInfo = ItemGroupBO.GetById(itemRow.group_id);
                 if (groupInfo.ItemGroup.Any())
@@ -286,7 +286,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
 
             SystemItemGroups oldType = DBCommon.GetItemGroup(oldItemRow.group_id);
             string oldGroupDescript = string.Empty;
-            if (oldType == SystemItemGroups.NONE)
+            if (oldType == SystemItemGroups.None)
             {
                 ItemGroupDS groupInfo = ItemGroupBO.GetById(oldItemRow.group_id);
                 if (groupInfo.ItemGroup.Any())
@@ -1265,11 +1265,11 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             Enum.TryParse(moveSortCore, out type);
             switch (type)
             {
-                case AccountTypeEnum.Primary:
+                case AccountTypeEnum.Main:
                     return "Основной";
-                case AccountTypeEnum.Makings:
+                case AccountTypeEnum.Earnest:
                     return "Задатки";
-                case AccountTypeEnum.Mortgage:
+                case AccountTypeEnum.Pledge:
                     return "Залоговый";
                 case AccountTypeEnum.RewardAU:
                     return "Вознаграждение АУ";
