@@ -16,9 +16,10 @@ namespace Interop.Mimelio.Subsidiary
     public class ControlPersonAPI
     {
         /// <summary>
-        /// Ссылка на сервер
+        /// Ссылка на сервер: the app setting "Interop.Mimelio.Subsidiary.ControlPersonAPI.base-url",
+        /// else the vendor's address.
         /// </summary>
-        private const string server = "https://rkdl.rsit.ru";
+        private static string server => System.Configuration.ConfigurationManager.AppSettings[typeof(ControlPersonAPI).FullName + ".base-url"] ?? "https://rkdl.rsit.ru";
 
         /// <summary>
         /// Токен
