@@ -1,0 +1,105 @@
+extern alias host;
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using Interop.Datamart;
+using valvinia.mod;
+using Xunit;
+
+namespace valvinia.Tests
+{
+    /// <summary>
+    /// The host side of the remote pages: a page's ajax call goes through the host wrapper
+    /// (134) into the module's own AppDomain and back to the host bind over a database made from
+    /// the program's schema.
+    /// </summary>
+    public class HostBindsTests : IClassFixture<PgDatabase>
+    {
+        readonly PgDatabase m_db;
+        readonly List<DMStatisticSections> m_sent = new List<DMStatisticSections>();
+
+        public HostBindsTests(PgDatabase db)
+        {
+            m_db = db;
+            var dir = Path.GetDirectoryName(new Uri(typeof(HostBindsTests).Assembly.CodeBase).LocalPath);
+            // the tables these binds read, as the program's schema declares them
+            var schema = File.ReadAllText(Path.Combine(dir, "ama-pg.sql"));
+            foreach (var table in new[] { "ProcedureList", "Manager", "Deptor", "ManagerProcedure" })
+            {
+                var start = schema.IndexOf("CREATE TABLE " + table + " (");
+                PgDatabase.Execute(db.ConnectionString, "DROP TABLE IF EXISTS " + table + "; " + schema.Substring(start, schema.IndexOf("\n);", start) + 3 - start));
+            }
+            for (var up = dir; up != null; up = Path.GetDirectoryName(up))
+                if (File.Exists(Path.Combine(up, "bin", "modules", "modules.json"))) { Modules.set_path(Path.Combine(up, "bin", "modules")); break; }
+            PgDatabase.Execute(db.ConnectionString, @"
+                delete from ManagerProcedure; delete from Deptor; delete from Manager;
+                insert into ProcedureList (procedure_id, name, shortname) values
+                  ('7a000000-0000-0000-0000-000000000001', 'Реализация имущества гражданина', 'РИ');
+                insert into Manager (manager_id, inn, lastname, firstname, middlename, snils, email, phone, elrolor_regnum,
+                                     shortsro, memberof, sro_inn, reception_time_begin, reception_time_end, c_address)
+                values ('3a000000-0000-0000-0000-000000000001', '770000000001', 'Петров', 'Пётр', 'Петрович', '112-233-445 95',
+                        'au@mail.test', '+7 900 000-00-00', '12345', 'СРО АУ', 'Союз арбитражных управляющих', '7700000000',
+                        '2024-01-01 09:00', '2024-01-01 17:30', 'г Москва, ул Арбат, д 1');
+                insert into Deptor (deptor_id, name, inn) values
+                  ('de000000-0000-0000-0000-000000000001', 'Иванов Иван Иванович', '500100732259'),
+                  ('de000000-0000-0000-0000-000000000002', 'Иванова Мария Петровна', '500100732260'),
+                  ('de000000-0000-0000-0000-000000000003', 'Сидоров Пётр Ильич', '500100732261');
+                insert into ManagerProcedure (manproc_id, manager_id, deptor_id, procedure_id, procedure_start, closed) values
+                  ('a0000000-0000-0000-0000-000000000001', '3a000000-0000-0000-0000-000000000001', 'de000000-0000-0000-0000-000000000001', '7a000000-0000-0000-0000-000000000001', '2023-05-01', false),
+                  ('a0000000-0000-0000-0000-000000000002', '3a000000-0000-0000-0000-000000000001', 'de000000-0000-0000-0000-000000000002', '7a000000-0000-0000-0000-000000000001', '2024-02-01', true),
+                  ('a0000000-0000-0000-0000-000000000003', '3a000000-0000-0000-0000-000000000001', 'de000000-0000-0000-0000-000000000003', '7a000000-0000-0000-0000-000000000001', '2024-03-01', false);");
+        }
+
+        sealed class Filter : valvinia.mod.soldebex.bind_gartaro.IProcedureFilter
+        {
+            public Guid? FilterByManagerId { get; set; }
+            public Guid? FilterByProcedureTypeId { get; set; }
+            public valvinia.mod.soldebex.bind_gartaro.ProceduresCloseTypes LoadProceduresByClosed { get; set; }
+        }
+
+        sealed class Sender : IDatamartSender
+        {
+            public List<DMStatisticSections> Sent;
+            public void DoSendStatisticToDatamart(DMStatisticSections section, System.Data.IDbTransaction tr = null) => Sent.Add(section);
+        }
+
+        [Fact]
+        public void Publisher_procedure_select2_lists_the_open_procedures_matching_the_debtor_name()
+        {
+            var rsks = new host::gartaro.mod.rsks.Module(m_db.ConnectionString, (p, t) => "", new Filter { LoadProceduresByClosed = valvinia.mod.soldebex.bind_gartaro.ProceduresCloseTypes.OnlyOpen }, code => { }, null);
+            var answer = (torlavan.models.Procedure)rsks.browser_external_ajax("GET", "ui.php?action=ama.procedure.select2&q=ИВАН&manager_inn=770000000001", null);
+            Assert.Equal(new[] { "РИ, Иванов Иван Иванович" }, answer.results.Select(r => r.text).ToArray());
+
+            var all = (torlavan.models.Procedure)new host::gartaro.mod.rsks.Module(m_db.ConnectionString, (p, t) => "", new Filter(), code => { }, null)
+                .browser_external_ajax("GET", "ui.php?action=ama.procedure.select2", null);
+            Assert.Equal(new[] { "a0000000-0000-0000-0000-000000000003", "a0000000-0000-0000-0000-000000000002", "a0000000-0000-0000-0000-000000000001" },
+                all.results.Select(r => r.id).ToArray());
+        }
+
+        [Fact]
+        public void Court_filing_page_gets_the_manager_from_the_program_and_counts_its_marks()
+        {
+            var resk = new host::valvinia.mod.welrinix.Module(m_db.ConnectionString, null, new valvinia.mod.welrinix.binded.AddressProvider(),
+                new valvinia.mod.welrinix.binded.FunctionMarker(new Sender { Sent = m_sent }));
+
+            var manager = (torlavan.models.manager.ManagerInfo)resk.browser_external_ajax("GET", "man-debtor-ui.php?action=manager.info&inn=770000000001", null);
+            Assert.Equal("Петров", manager.LastName);
+            Assert.Equal("12345", manager.efrsbNumber);
+            Assert.Equal("09:00", manager.ExtraParams.ReceptionHours.Start);
+            Assert.Equal("17:30", manager.ExtraParams.ReceptionHours.End);
+            Assert.Equal("Союз арбитражных управляющих", manager.ExtraParams.SRO.FullName);
+            Assert.Equal("", manager.ExtraParams.Facsimile);
+
+            resk.browser_external_ajax("GET", "man-debtor-ui.php?action=signing.certs&ignore_validation=true", null);
+            Assert.Equal(new[] { DMStatisticSections.ReskСertificatesList }, m_sent.ToArray());
+        }
+
+        [Fact]
+        public void Unknown_manager_fails_the_page_call()
+        {
+            var resk = new host::valvinia.mod.welrinix.Module(m_db.ConnectionString, null, null, new valvinia.mod.welrinix.binded.FunctionMarker(new Sender { Sent = m_sent }));
+            Assert.ThrowsAny<Exception>(() => resk.browser_external_ajax("GET", "man-debtor-ui.php?action=manager.info&inn=000000000000", null));
+        }
+    }
+}
