@@ -1,3 +1,5 @@
+using DomainExtensions;
+
 namespace Answers
 {
     internal enum AnswerOption

@@ -675,7 +675,7 @@ namespace Interop.Elrolor.Controller
                 return string.Empty;
             }
             // The name is declined into the genitive case, as the summary requires.
-            return StringUtils.GetTextToPadezh(contactRow.lastname, Padezh.Genetive);
+            return StringUtils.GetTextToPadezh(contactRow.lastname, Padezh.Genitive);
         }
 
         /// <summary>

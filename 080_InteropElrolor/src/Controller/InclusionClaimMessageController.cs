@@ -7,6 +7,7 @@ using OBVEVO.Data.BO;
 using OBVEVO.Data.DAO;
 using OBVEVO.Domain.Declension;
 using OBVEVO.Domain.Efrsb;
+using CreditorSelectForEfsrb = OBVEVO.Domain.Efrsb.CreditorSelectForEfsrb;
 using OBVEVO.Subsidiary.Data;
 using System;
 using System.Collections.Generic;
@@ -253,7 +254,7 @@ namespace Interop.Elrolor.Controller
             {
                 return string.Empty;
             }
-            return StringUtils.GetTextToPadezh(contactRow.lastname, Padezh.Vinitelny);
+            return StringUtils.GetTextToPadezh(contactRow.lastname, Padezh.Accusative);
         }
 
         private static string GetVerdictNumber(ManagerProcedureDS.ManagerProcedureRow manProcRow)
@@ -480,7 +481,7 @@ namespace Interop.Elrolor.Controller
                                                                           claim.ContactRow.IslastnameNull() ? string.Empty : claim.ContactRow.lastname);
                 // The last argument is the inverse of sex. It is passed on to the declension
                 // library as it stands.
-                fio = MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(fio, Padezh.Imenitelny, !claim.ContactRow.sex);
+                fio = MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(fio, Padezh.Nominative, !claim.ContactRow.sex);
             }
             else
             {

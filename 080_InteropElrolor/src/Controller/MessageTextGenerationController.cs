@@ -177,7 +177,7 @@ namespace Interop.Elrolor.Controller
             // inserted unchanged and may not agree grammatically with "решением"/"определением".
             if (Settings.Instance.AUseMorpher)
             {
-                return StringUtils.GetTextToPadezh(courtName, Padezh.ВинительныйПадеж);
+                return StringUtils.GetTextToPadezh(courtName, Padezh.Accusative);
             }
             else
 			{
@@ -306,7 +306,7 @@ namespace Interop.Elrolor.Controller
                     {
                         // The declined form is requested only when some name part exists.
                         // Otherwise a placeholder is printed instead of an empty declension.
-                        debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.ВинительныйПадеж);
+                        debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Accusative);
                     }
                 }
 
@@ -409,7 +409,7 @@ namespace Interop.Elrolor.Controller
             var messageBuilder = new StringBuilder();
 
             DBCommon.ManagerProcedureType procedureType = ManagerTitleController.GetProcedureType(manProcRow);
-            string appointedText = ManagerTitleController.GetTitle(manProcRow, Padezh.Предложный, true, false, true);
+            string appointedText = ManagerTitleController.GetTitle(manProcRow, Padezh.PrepositionalNoPreposition, true, false, true);
             // The title is in the prepositional case ("конкурсным управляющим ... утвержден"). The
             // feminine ending "а" is added when the sex flag is false.
             appointedText += " утвержден";
@@ -528,7 +528,7 @@ namespace Interop.Elrolor.Controller
             sb.AppendFormat("член {0}",
                 managerRow.IsmemberofNull() || string.IsNullOrEmpty(managerRow.memberof)
                     ? HRULE12
-                    : ManagerBO.GetSroNameToPadezh(managerRow.memberof, Padezh.ВинительныйПадеж));
+                    : ManagerBO.GetSroNameToPadezh(managerRow.memberof, Padezh.Accusative));
 
             // Missing OGRN and INN get the short 4-underscore placeholder. sro_address is inserted
             // as it is, with no placeholder.
@@ -584,7 +584,7 @@ namespace Interop.Elrolor.Controller
                 string message;
                 // The title is put in the dative case for the phrase "адрес для направления
                 // корреспонденции конкурсному управляющему".
-                message = ManagerTitleController.GetTitle(manProcRow, Padezh.ДательныйПадеж, false, false, true);
+                message = ManagerTitleController.GetTitle(manProcRow, Padezh.Dative, false, false, true);
 
                 string manAdress = ManagerProcedureBO.CheckDBNull(managerRow, "c_address", string.Empty);
 
@@ -737,7 +737,7 @@ namespace Interop.Elrolor.Controller
             }
 
             DBCommon.ManagerProcedureType procedureType = DBCommon.GetProcedureType(manProcRow.procedure_id);
-            string managerTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.ДательныйПадеж, false, true, true);
+            string managerTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.Dative, false, true, true);
             // Only a null correspondence address switches to the a_ fields. An empty but non-null
             // c_address is printed empty.
             string managerAddress = managerRow.Isc_addressNull()
@@ -764,7 +764,7 @@ namespace Interop.Elrolor.Controller
                     stringBuilder.AppendLine();
                     stringBuilder.Append("Реестр требований кредиторов подлежит закрытию " + registryCloseDate +
                         " (по истечении двух месяцев с даты опубликования сообщения об открытии конкурсного производства в отношении " +
-                        StringUtils.GetTextToPadezh(debtorRow.name, Padezh.ВинительныйПадеж) + " в газете «Коммерсантъ»). " + addressText);
+                        StringUtils.GetTextToPadezh(debtorRow.name, Padezh.Accusative) + " в газете «Коммерсантъ»). " + addressText);
                     // For bankruptcy proceedings and external administration, the hearing line
                     // depends on the setting. Observation and restructuring always print their own
                     // hearing sentence.
@@ -784,7 +784,7 @@ namespace Interop.Elrolor.Controller
                     DeclensionFIOInfo restructuringDebtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow);
                     stringBuilder.AppendLine();
                     stringBuilder.Append("Для целей включения в реестр требований кредиторов и участия в первом собрании кредиторов требования принимаются в течение двух месяцев с даты опубликования сообщения о введении в отношении " +
-                        DeclensionExtensions.FormatFioInfoInCase(restructuringDebtorDeclension, Padezh.ВинительныйПадеж) +
+                        DeclensionExtensions.FormatFioInfoInCase(restructuringDebtorDeclension, Padezh.Accusative) +
                         " реструктуризации долгов в газете «Коммерсантъ». " + addressText).AppendLine();
                     stringBuilder.AppendFormat("Судебное заседание по рассмотрению дела о банкротстве назначено на {0}.", courtHearingText);
                     break;
@@ -794,7 +794,7 @@ namespace Interop.Elrolor.Controller
                     stringBuilder.AppendLine();
                     stringBuilder.Append("Реестр требований кредиторов подлежит закрытию " + registryCloseDate +
                         " (по истечении двух месяцев с даты опубликования сообщения о введении реализации имущества " +
-                        DeclensionExtensions.FormatFioInfoInCase(realizationDebtorDeclension, Padezh.ВинительныйПадеж) +
+                        DeclensionExtensions.FormatFioInfoInCase(realizationDebtorDeclension, Padezh.Accusative) +
                         " в газете «Коммерсантъ»). " + addressText);
                     // For realization the hearing sentence appears only when a session date is
                     // stored, so no blank template is printed in that case.
@@ -825,14 +825,14 @@ namespace Interop.Elrolor.Controller
             stringBuilder.Append(GetLongFoundation(efrsbMessageSettingsInfo, manProcRow, debtorRow, managerRow, true));
             stringBuilder.AppendLine().AppendLine();
 
-            var debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.ВинительныйПадеж).Trim();
+            var debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Accusative).Trim();
             string determinationType = HRULE12;
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
             // With no court contact the court name stays a placeholder. The hearing helper below
             // then receives null from FirstOrDefault.
             if (contactDs.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.ВинительныйПадеж);
+                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
             }
 
             // The date of the court act is always left blank, to be filled in by hand.
@@ -865,7 +865,7 @@ namespace Interop.Elrolor.Controller
 
             // The procedure_id-based overload of GetTitle is used here, with the is_iomanager flag
             // passed explicitly.
-            var procedureName = ManagerTitleController.GetTitle(manProcRow.procedure_id, manProcRow.is_iomanager, Padezh.ВинительныйПадеж, false, true);
+            var procedureName = ManagerTitleController.GetTitle(manProcRow.procedure_id, manProcRow.is_iomanager, Padezh.Accusative, false, true);
             stringBuilder.AppendFormat("от исполнения обязанностей {0} {1}.", procedureName, debtorName);
 
             if (efrsbMessageSettingsInfo.ShowDateNextCourtHearing)
@@ -895,7 +895,7 @@ namespace Interop.Elrolor.Controller
             stringBuilder.Append(GetLongFoundation(efrsbMessageSettingsInfo, manProcRow, debtorRow, managerRow, true));
             stringBuilder.AppendLine().AppendLine();
 
-            string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.ВинительныйПадеж).Trim();
+            string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Accusative).Trim();
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
 
             string courtActName = CourtActDeterminationType(procedureFinish);
@@ -934,14 +934,14 @@ namespace Interop.Elrolor.Controller
             var sb = new StringBuilder();
 
             // Dative case is needed here because of "требования кредиторов к <debtor>".
-            string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.ДательныйПадеж).Trim();
+            string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Dative).Trim();
             string determinationType = HRULE12;
             string courtAddress = HRULE12;
 
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
             if (contactDs.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.ВинительныйПадеж);
+                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
                 courtAddress = StringUtils.Address(contactDs.Contact[0].post_index,
                                                    contactDs.Contact[0].region1,
                                                    contactDs.Contact[0].city,
@@ -979,16 +979,16 @@ namespace Interop.Elrolor.Controller
         {
             bool isPhysical = DeptorBO.IsPhysical(debtorRow);
 
-            string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.ВинительныйПадеж).Trim();
-            string manager = DeclensionExtensions.FormatFioInfoInCase(ManagerDeclension.GetNameDeclension(managerRow), Padezh.ВинительныйПадеж);
-            string procedureName = ManagerTitleController.GetTitle(manProcRow, Padezh.ВинительныйПадеж, false, true, true);
-            string io = ManagerTitleController.GetIO(manProcRow, Padezh.ВинительныйПадеж, true, true);
+            string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Accusative).Trim();
+            string manager = DeclensionExtensions.FormatFioInfoInCase(ManagerDeclension.GetNameDeclension(managerRow), Padezh.Accusative);
+            string procedureName = ManagerTitleController.GetTitle(manProcRow, Padezh.Accusative, false, true, true);
+            string io = ManagerTitleController.GetIO(manProcRow, Padezh.Accusative, true, true);
             string determinationType = HRULE12;
 
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
             if (contactDs.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.ВинительныйПадеж);
+                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
             }
 
             StringBuilder stringBuilder = new StringBuilder();
@@ -1020,16 +1020,16 @@ namespace Interop.Elrolor.Controller
         private static string GetArbitralDecree23MessageText(EfrsbMessageSettingsInfo efrsbMessageSettingsInfo, ManagerProcedureDS.ManagerProcedureRow manProcRow, ManagerDS.ManagerRow managerRow, DeptorDS.DeptorRow debtorRow)
         {
             bool isDeptorPhysical = DeptorBO.IsPhysical(debtorRow);
-            string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.ВинительныйПадеж).Trim();
-            string managerName = DeclensionExtensions.FormatFioInfoInCase(ManagerDeclension.GetNameDeclension(managerRow), Padezh.ВинительныйПадеж);
+            string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Accusative).Trim();
+            string managerName = DeclensionExtensions.FormatFioInfoInCase(ManagerDeclension.GetNameDeclension(managerRow), Padezh.Accusative);
             string determinationType = HRULE12;
 
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
             if (contactDs.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.ВинительныйПадеж);
+                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
             }
-            string io = ManagerTitleController.GetIO(manProcRow, Padezh.ВинительныйПадеж, true, true);
+            string io = ManagerTitleController.GetIO(manProcRow, Padezh.Accusative, true, true);
             // When io is present it is put directly in front of the fixed words, so it must end
             // with its own space.
             string ar = "арбитражного управляющего";
@@ -1070,7 +1070,7 @@ namespace Interop.Elrolor.Controller
             stringBuilder.Append(GetLongFoundation(efrsbMessageSettingsInfo, manProcRow, debtorRow, managerRow, true));
             stringBuilder.AppendLine().AppendLine();
 
-            string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.ВинительныйПадеж).Trim();
+            string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Accusative).Trim();
             string determinationType = HRULE12;
             string courtActName = "определением";
             string date = "__.__.____ г.";
@@ -1078,7 +1078,7 @@ namespace Interop.Elrolor.Controller
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
             if (contactDs.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.ВинительныйПадеж);
+                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
             }
             DBCommon.ManagerProcedureType procedureId = DBCommon.GetProcedureType(manProcRow.procedure_id);
             List<DBCommon.ManagerProcedureType> exeptionProcedures = new List<DBCommon.ManagerProcedureType>
@@ -1136,7 +1136,7 @@ namespace Interop.Elrolor.Controller
                 !contact.IslastnameNull() &&
                 !string.IsNullOrEmpty(contact.lastname))
             {
-                determinationType = StringUtils.GetTextToPadezh(contact.lastname, Padezh.ВинительныйПадеж);
+                determinationType = StringUtils.GetTextToPadezh(contact.lastname, Padezh.Accusative);
             }
 
             messageBuilder.AppendFormat("Определением {0} от __.__._____г.", determinationType);
@@ -1179,8 +1179,8 @@ namespace Interop.Elrolor.Controller
             string debtorNameNP = StringUtils.FullName(debtorRow.first_name, debtorRow.middle_name, debtorRow.last_name);
             DeclensionFIOInfo debtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow);
             DeclensionFIOInfo managerDeclension = ManagerDeclension.GetNameDeclension(managerRow);
-            var debtorName = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.ВинительныйПадеж).Trim();
-            var managerName = DeclensionExtensions.FormatFioInfoInCase(managerDeclension, Padezh.ВинительныйПадеж).Trim();
+            var debtorName = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.Accusative).Trim();
+            var managerName = DeclensionExtensions.FormatFioInfoInCase(managerDeclension, Padezh.Accusative).Trim();
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
 
             var determinationType = CourtActDeterminationType(procedureFinish);
@@ -1284,7 +1284,7 @@ namespace Interop.Elrolor.Controller
                 actualContinueDate = GetActualCourtDocDateString(manProcRow.procedure_continue_history_json);
             }
 
-            string managerTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.ИменительныйПадеж, true, true, true);
+            string managerTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.Nominative, true, true, true);
             DBCommon.ManagerProcedureType procedureType = DBCommon.GetProcedureType(manProcRow.procedure_id);
             string courtName = HRULE12;
             string courtAddress = HRULE12;
@@ -1311,7 +1311,7 @@ namespace Interop.Elrolor.Controller
                                                        contactDs.Contact[0].region1,
                                                        contactDs.Contact[0].city,
                                                        contactDs.Contact[0].a_address);
-                    courtName = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.ВинительныйПадеж);
+                    courtName = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
                 }
 
                 messageBuilder.Append(courtName);
@@ -1360,7 +1360,7 @@ namespace Interop.Elrolor.Controller
                     string debtorName = HRULE12;
                     if (!string.IsNullOrEmpty(fullName))
                     {
-                        debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.ВинительныйПадеж);
+                        debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Accusative);
                     }
                     messageBuilder.Append(debtorName);
 
@@ -1398,7 +1398,7 @@ namespace Interop.Elrolor.Controller
             }
 
             messageBuilder.Append(" г. Судебное заседание по рассмотрению отчета ");
-            messageBuilder.Append(ManagerTitleController.GetTitle(manProcRow, Padezh.ВинительныйПадеж, false, false, false));
+            messageBuilder.Append(ManagerTitleController.GetTitle(manProcRow, Padezh.Accusative, false, false, false));
             messageBuilder.Append(" о результатах проведения ").Append(procedureName).Append(" назначено на ");
 
             if (manProcRow.Isnext_session_dateNull())
@@ -1446,7 +1446,7 @@ namespace Interop.Elrolor.Controller
                     var contact = contactDs.Contact[0];
                     if (!string.IsNullOrEmpty(contact.lastname))
                     {
-                        determinationType = StringUtils.GetTextToPadezh(contact.lastname, Padezh.ВинительныйПадеж);
+                        determinationType = StringUtils.GetTextToPadezh(contact.lastname, Padezh.Accusative);
                     }
                 }
             }
@@ -1545,7 +1545,7 @@ namespace Interop.Elrolor.Controller
             {
                 stringBuilder.AppendLine().AppendLine();
 
-                string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.ВинительныйПадеж).Trim();
+                string debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Accusative).Trim();
 
                 stringBuilder.AppendFormat("Настоящим сообщаю, что на основании проведенной проверки наличия признаков фиктивного и преднамеренного банкротства должника – {0} были сделаны следующие выводы:", debtorName);
                 stringBuilder.AppendLine().AppendFormat("- об отсутствии признаков преднамеренного банкротства {0};", debtorName);
@@ -1606,7 +1606,7 @@ namespace Interop.Elrolor.Controller
             {
                 if (!debtorRow.IsnameNull())
                 {
-                    name = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.ВинительныйПадеж);
+                    name = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow), Padezh.Accusative);
                 }
             }
             else if (!debtorRow.IsnameNull())
@@ -1698,7 +1698,7 @@ namespace Interop.Elrolor.Controller
             ProcedureDS proceduresDs = ProcedureBO.GetById(manProcRow.procedure_id);
             if (proceduresDs.Procedure.Count > 0)
             {
-                procedureName = ManagerTitleController.GetTitle(manProcRow, Padezh.ИменительныйПадеж, false, false, true);
+                procedureName = ManagerTitleController.GetTitle(manProcRow, Padezh.Nominative, false, false, true);
 
                 // The deceased-citizen type uses a fixed genitive phrase instead of the
                 // procedure's stored padezh_name.
@@ -1789,7 +1789,7 @@ namespace Interop.Elrolor.Controller
                         sb.AppendFormat("определением {0}", arbMan);
                         break;
                     case OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution:
-                        sb.AppendFormat("постановлением {0}", StringUtils.GetTextToPadezh(manProcRow.begin_foundation_court, Padezh.ВинительныйПадеж));
+                        sb.AppendFormat("постановлением {0}", StringUtils.GetTextToPadezh(manProcRow.begin_foundation_court, Padezh.Accusative));
                         break;
                     default:
                         sb.AppendFormat("решением {0}", arbMan);
@@ -1837,7 +1837,7 @@ namespace Interop.Elrolor.Controller
                 string sroName = HRULE12;
                 if (!managerRow.IsmemberofNull() && !string.IsNullOrEmpty(managerRow.memberof))
                 {
-                    sroName = ManagerBO.GetSroNameToPadezh(managerRow.memberof, Padezh.ВинительныйПадеж);
+                    sroName = ManagerBO.GetSroNameToPadezh(managerRow.memberof, Padezh.Accusative);
                 }
 
                 string sroOgrn = HRULE12;
@@ -1981,7 +1981,7 @@ namespace Interop.Elrolor.Controller
             message.AppendFormat("Настоящим сообщаю, что {0} г. ",
                 !subsidiaryDetails.ДатаТребований.HasValue ? "__.__.____" : subsidiaryDetails.ДатаТребований.Value.ToShortDateString());
 
-            var procedureName = ManagerTitleController.GetTitle(manProcRow, Padezh.ИменительныйПадеж, false, false, true);
+            var procedureName = ManagerTitleController.GetTitle(manProcRow, Padezh.Nominative, false, false, true);
             message.AppendFormat("{0} обратился в {1} ", procedureName, courtName);
             message.AppendFormat("с заявлением о привлечении {0} ", subsidiaryDetails.ПривлечённыеЛица);
 
@@ -2010,7 +2010,7 @@ namespace Interop.Elrolor.Controller
         {
             var message = new StringBuilder();
 
-            var contactFullname = ManagerTitleController.GetTitle(manProcRow, Padezh.РодительныйПадеж, false, false, true);
+            var contactFullname = ManagerTitleController.GetTitle(manProcRow, Padezh.Genitive, false, false, true);
             var claimDate = subsidiaryDetails.ДатаТребований.HasValue
                 ? subsidiaryDetails.ДатаТребований.Value.ToShortDateString()
                 : "__.__.____";
@@ -2097,7 +2097,7 @@ namespace Interop.Elrolor.Controller
         {
             bool isPhysical = DeptorBO.IsPhysical(debtorRow);
 
-            string managerName = ManagerTitleController.GetTitle(manProcRow, Padezh.Предложный, false, false, true);
+            string managerName = ManagerTitleController.GetTitle(manProcRow, Padezh.PrepositionalNoPreposition, false, false, true);
             // The court contact must exist. Its name is inserted without declension after "в".
             string arbitralName = ContactBO.GetById(manProcRow.contact_id).Contact[0].lastname;
 
@@ -2146,7 +2146,7 @@ namespace Interop.Elrolor.Controller
             stringBuilder.Append(GetLongFoundation(efrsbMessageSettingsInfo, manProcRow, debtorRow, managerRow, true));
 
             string determinationType = ContactBO.GetById(manProcRow.contact_id).Contact[0].lastname;
-            string determinationTypeVin = StringUtils.GetTextToPadezh(determinationType, Padezh.ВинительныйПадеж);
+            string determinationTypeVin = StringUtils.GetTextToPadezh(determinationType, Padezh.Accusative);
 
             foreach (SubsidiaryInfo subsidiaryDetails in subsidiaryList.Where(p => p.Результат == AttractResult))
             {
@@ -2200,10 +2200,10 @@ namespace Interop.Elrolor.Controller
 
             bool isPhysical = DeptorBO.IsPhysical(debtorRow);
 
-            string managerName = ManagerTitleController.GetTitle(manProcRow, Padezh.ИменительныйПадеж, false, false, true);
+            string managerName = ManagerTitleController.GetTitle(manProcRow, Padezh.Nominative, false, false, true);
 
             stringBuilder.Append(GetLongFoundation(efrsbMessageSettingsInfo, manProcRow, debtorRow, managerRow, true));
-            string determinationType = StringUtils.GetTextToPadezh(ContactBO.GetById(manProcRow.contact_id).Contact[0].lastname, Padezh.ВинительныйПадеж);
+            string determinationType = StringUtils.GetTextToPadezh(ContactBO.GetById(manProcRow.contact_id).Contact[0].lastname, Padezh.Accusative);
 
             if (subsidiaryList.Any())
             {
@@ -2401,11 +2401,11 @@ namespace Interop.Elrolor.Controller
             string determinationType = HRULE12;
             if (procedureFinish == null && contact.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contact.Contact[0].lastname, Padezh.ВинительныйПадеж);
+                determinationType = StringUtils.GetTextToPadezh(contact.Contact[0].lastname, Padezh.Accusative);
             }
             else
             {
-                determinationType = StringUtils.GetTextToPadezh(procedureFinish.CourtName, Padezh.ВинительныйПадеж);
+                determinationType = StringUtils.GetTextToPadezh(procedureFinish.CourtName, Padezh.Accusative);
             }
 
             return determinationType;

@@ -506,28 +506,28 @@ namespace App.Declension.Extensions
         /// rather than a real one. Keep it at zero: zero is the default value of any enum field, so
         /// a CreditorQueue that was never assigned reads as None and not as a real rank.
         /// </summary>
-        [Answers.EfrsbValue] None = 0,
+        [DomainExtensions.EfrsbValue] None = 0,
         /// <summary>
         /// The first four ranks use values 1 to 4, which match the number in their labels. Code
         /// that casts a rank number to this enum, or this enum to an int, depends on that match, so
         /// keep each value equal to its rank number.
         /// </summary>
-        [Answers.EfrsbValue("1 очередь")] FirstQueue = 1,
-        [Answers.EfrsbValue("2 очередь")] SecondQueue = 2,
-        [Answers.EfrsbValue("3 очередь")] ThirdQueue = 3,
-        [Answers.EfrsbValue("4 очередь")] FourthQueue = 4,
+        [DomainExtensions.EfrsbValue("1 очередь")] FirstQueue = 1,
+        [DomainExtensions.EfrsbValue("2 очередь")] SecondQueue = 2,
+        [DomainExtensions.EfrsbValue("3 очередь")] ThirdQueue = 3,
+        [DomainExtensions.EfrsbValue("4 очередь")] FourthQueue = 4,
         /// <summary>
         /// Claims counted outside the register take value 5, right after the four numbered ranks.
         /// They are not a fifth rank, so do not treat 5 as a rank number when comparing or sorting
         /// by value.
         /// </summary>
-        [Answers.EfrsbValue("За реестром")] OutOfRegistryQueue = 5,
+        [DomainExtensions.EfrsbValue("За реестром")] OutOfRegistryQueue = 5,
         /// <summary>
         /// A catch-all for claims that fit none of the ranks above. It is the last member, so a new
         /// kind of rank added later should take a new value rather than reuse 6 or shift the
         /// existing values.
         /// </summary>
-        [Answers.EfrsbValue("Иное")] Other = 6,
+        [DomainExtensions.EfrsbValue("Иное")] Other = 6,
 
     }
     

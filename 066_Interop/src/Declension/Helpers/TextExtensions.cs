@@ -18,21 +18,21 @@ namespace Declension.Helpers
         }
 
         public static string FormatByCase(this OBVEVO.Domain.Declension.DeclensionFIOInfo info,
-            OBVEVO.Domain.Declension.Padezh padezh = OBVEVO.Domain.Declension.Padezh.I)
+            OBVEVO.Domain.Declension.Padezh padezh = OBVEVO.Domain.Declension.Padezh.Nominative)
         {
             switch (padezh)
             {
-                case OBVEVO.Domain.Declension.Padezh.I:
+                case OBVEVO.Domain.Declension.Padezh.Nominative:
                     return info.Nominative.FormatFullName();
-                case OBVEVO.Domain.Declension.Padezh.R:
+                case OBVEVO.Domain.Declension.Padezh.Genitive:
                     return info.Genitive.FormatFullName();
-                case OBVEVO.Domain.Declension.Padezh.D:
+                case OBVEVO.Domain.Declension.Padezh.Dative:
                     return info.Dative.FormatFullName();
-                case OBVEVO.Domain.Declension.Padezh.V:
+                case OBVEVO.Domain.Declension.Padezh.Accusative:
                     return info.Accusative.FormatFullName();
-                case OBVEVO.Domain.Declension.Padezh.T:
+                case OBVEVO.Domain.Declension.Padezh.Ablative:
                     return info.Ablative.FormatFullName();
-                case OBVEVO.Domain.Declension.Padezh.P:
+                case OBVEVO.Domain.Declension.Padezh.PrepositionalNoPreposition:
                     return info.Prepositional.FormatFullName();
                 // A case value outside the six handled ones yields an empty string rather than
                 // throwing.

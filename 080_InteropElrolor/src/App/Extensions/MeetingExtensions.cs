@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 using System.Text.RegularExpressions;
-using OBVEVO.Data.AssemblyDS;
+using static OBVEVO.Data.AssemblyDS;
 using OBVEVO.Domain.CreditorMeetings;
 using OBVEVO.Domain.CreditorMeetings.Member;
 

@@ -241,7 +241,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
 
             var creditor = firstClaim.ContactRow;
             var isFLType = creditor.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person);
-            var creditorName = isFLType ? StringUtils.GetTextToPadezh(creditor.ContactFullName, Padezh.Родительный) : creditor.lastname;
+            var creditorName = isFLType ? StringUtils.GetTextToPadezh(creditor.ContactFullName, Padezh.Genitive) : creditor.lastname;
 
             decimal sum=0;
             var sumStr = "____";
@@ -263,7 +263,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
                 sumStr = sum.ToString("n");
             }
 
-            var managerTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.Именительный, false, true, true);
+            var managerTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.Nominative, false, true, true);
 
             var creditorInfo = GetContactInnOgrn(firstClaim.ContactRow);
 
@@ -296,7 +296,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
         {
             var sb = new StringBuilder();
 
-            var managerTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.Именительный, false, true, true);
+            var managerTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.Nominative, false, true, true);
             sb.AppendFormat("Настоящим " + managerTitle+ " уведомляет");
 
             if (creditorClaims.Count > 1)
@@ -348,7 +348,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
             // Individuals are named by full name in the genitive case; others by short name,
             // falling back to lastname.
             var isFiz = (creditorContact?.type_id ?? Guid.Empty) == DBCommon.GetGuid(DBCommon.ContactType.Person);
-            var creditorInfo = isFiz ? StringUtils.GetTextToPadezh(creditorContact.ContactFullName, Padezh.Родительный) : GetDisplayName(creditorContact);
+            var creditorInfo = isFiz ? StringUtils.GetTextToPadezh(creditorContact.ContactFullName, Padezh.Genitive) : GetDisplayName(creditorContact);
             var innOgrnCreditorInfo = GetInnOgrnText(creditorContact.IsinnNull()?string.Empty: creditorContact.inn, creditorContact.IsogrnNull() ? string.Empty : creditorContact.ogrn, isFiz);
 
             if (firstClaim.Queue == 100)

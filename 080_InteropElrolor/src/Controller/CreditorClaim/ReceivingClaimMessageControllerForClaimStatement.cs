@@ -109,10 +109,10 @@ namespace Interop.Elrolor.Controller.CreditorClaim
             // For a person, the full name is put into the genitive case. For other contact types,
             // lastname is inserted unchanged.
             var creditorSurnameGenetive = claimInfo.ContactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person)
-                    ? StringUtils.GetTextToPadezh(claimInfo.ContactRow.ContactFullName, Padezh.Rodit)
+                    ? StringUtils.GetTextToPadezh(claimInfo.ContactRow.ContactFullName, Padezh.Genitive)
                     : claimInfo.ContactRow.lastname;
 
-            string claimingPersonTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.Imen, false, true, true);
+            string claimingPersonTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.Nominative, false, true, true);
 
             string creditorRegistrationData = GetContactRegistrationDataString(claimInfo.ContactRow);
 

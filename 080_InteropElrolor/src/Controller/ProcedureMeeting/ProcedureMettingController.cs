@@ -104,7 +104,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                                                 // short one is null or empty.
                                                 if (DeptorBO.IsPhysical(debtorRow))
                                                 {
-                                                    debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow, null, null), Padezh.Предложный);
+                                                    debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow, null, null), Padezh.PrepositionalNoPreposition);
                                                 }
                                                 else
                                                 {
@@ -209,13 +209,13 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                                                 var title =
                                                     ManagerTitleController.GetTitle(
                                                         ManagerProcedureBO.GetByProcedureId(procedureId).ManagerProcedure
-                                                                          [0], Padezh.Именительный, false, false, true);
+                                                                          [0], Padezh.Nominative, false, false, true);
 
                                                 string debtorName = string.Empty;
 
                                                 if (DeptorBO.IsPhysical(debtorRow))
                                                 {
-                                                    debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow, null, null), Padezh.Предложный);
+                                                    debtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(debtorRow, null, null), Padezh.PrepositionalNoPreposition);
                                                 }
                                                 else
                                                 {
@@ -285,11 +285,11 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// meeting see it. For example, three suggestions get "1", "2", "3".
         /// </summary>
         private static void NumerateQuestions(Question[] shortQuestions,
-                                              AgendaItemType itemType = AgendaItemType.ВсеВопросы)
+                                              AgendaItemType itemType = AgendaItemType.Unknown)
         {
-            // The default ВсеВопросы is not in this set, so a call without an explicit type
+            // The default (Unknown: all questions) is not in this set, so a call without an explicit type
             // changes nothing.
-            AgendaItemType[] tmpTypes = {AgendaItemType.ДополнительныйВопрос, AgendaItemType.Предложение};
+            AgendaItemType[] tmpTypes = {AgendaItemType.AdditionalQuestions, AgendaItemType.RequestQuestion};
 
             if (tmpTypes.Contains(itemType))
             {
@@ -346,7 +346,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// Builds flat agenda items for one category, or for all of them in the order main,
         /// additional, suggestions. It returns null when meeting is null.
         /// </summary>
-        private static List<AgendaItem> GetAgendaItems(Meeting meeting, AgendaItemType itemType = AgendaItemType.ВсеВопросы)
+        private static List<AgendaItem> GetAgendaItems(Meeting meeting, AgendaItemType itemType = AgendaItemType.Unknown)
         {
             if (meeting == null)
                 return null;
@@ -357,27 +357,27 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             switch (itemType)
             {
-                case AgendaItemType.ВсеВопросы:
+                case AgendaItemType.Unknown:
                     questions.AddRange(sorted.MainQuestions);
                     // Numbering has to run before AddRange copies the references, so the items
                     // carry their own 1..n numbers instead of positional ones.
-                    NumerateQuestions(sorted.AdditionalQuestions, AgendaItemType.ДополнительныйВопрос);
+                    NumerateQuestions(sorted.AdditionalQuestions, AgendaItemType.AdditionalQuestions);
                     questions.AddRange(sorted.AdditionalQuestions);
-                    NumerateQuestions(sorted.Suggestions, AgendaItemType.Предложение);
+                    NumerateQuestions(sorted.Suggestions, AgendaItemType.RequestQuestion);
                     questions.AddRange(sorted.Suggestions);
                     break;
 
-                case AgendaItemType.Повестка:
+                case AgendaItemType.MainQuestion:
                     questions.AddRange(sorted.MainQuestions);
                     break;
 
-                case AgendaItemType.ДополнительныйВопрос:
-                    NumerateQuestions(sorted.AdditionalQuestions, AgendaItemType.ДополнительныйВопрос);
+                case AgendaItemType.AdditionalQuestions:
+                    NumerateQuestions(sorted.AdditionalQuestions, AgendaItemType.AdditionalQuestions);
                     questions.AddRange(sorted.AdditionalQuestions);
                     break;
 
-                case AgendaItemType.Предложение:
-                    NumerateQuestions(sorted.Suggestions, AgendaItemType.Предложение);
+                case AgendaItemType.RequestQuestion:
+                    NumerateQuestions(sorted.Suggestions, AgendaItemType.RequestQuestion);
                     questions.AddRange(sorted.Suggestions);
                     break;
             }
@@ -450,7 +450,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         public static string GetAgendaText(Meeting meeting)
         {
             var sb = new StringBuilder();
-            List<AgendaItem> agendaItems = GetAgendaItems(meeting, AgendaItemType.Повестка);
+            List<AgendaItem> agendaItems = GetAgendaItems(meeting, AgendaItemType.MainQuestion);
 
             int number = 0;
             for (int i = 0; i < agendaItems.Count(); i++)
@@ -616,9 +616,9 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         public static string GetNumeratedAgendaText(Meeting meeting, bool isEFRSB = false)
         {
             var sb = new StringBuilder();
-            List<AgendaItem> questions = GetAgendaItems(meeting, AgendaItemType.Повестка);
-            List<AgendaItem> predlozeniya = GetAgendaItems(meeting, AgendaItemType.Предложение);
-            List<AgendaItem> additionals = GetAgendaItems(meeting, AgendaItemType.ДополнительныйВопрос);
+            List<AgendaItem> questions = GetAgendaItems(meeting, AgendaItemType.MainQuestion);
+            List<AgendaItem> predlozeniya = GetAgendaItems(meeting, AgendaItemType.RequestQuestion);
+            List<AgendaItem> additionals = GetAgendaItems(meeting, AgendaItemType.AdditionalQuestions);
 
             int number = 1;
             foreach (AgendaItem question in questions)
@@ -693,16 +693,16 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             Meeting meeting = GetMeeting(assemblyRow);
 
             // Наименование должности руководителя управлющей организации в соответствующем падеже и его инициалы или фамилия, имя, отчество
-            String title = ManagerTitleController.GetTitle(managerProc, Padezh.Именительный, false, true, true);
+            String title = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, true, true);
 
             String shortDebtorName = String.Empty;
             if (DeptorBO.IsPhysical(deptor))
             {
-                shortDebtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.Предложный);
+                shortDebtorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.PrepositionalNoPreposition);
             }
             else
             {
-                shortDebtorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.Предложный);
+                shortDebtorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
             }
 
             // The foundation paragraph comes first, separated from the notice body by one blank
@@ -791,7 +791,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             // Наименование должности руководителя управлющей организации в соответствующем падеже
             //и его инициалы или фамилия, имя, отчество в дательном падеже
-            String title = ManagerTitleController.GetTitle(managerProc, Padezh.Дательный, false, false, true);
+            String title = ManagerTitleController.GetTitle(managerProc, Padezh.Dative, false, false, true);
 
             // Контактный номер телефона управляющего безопасно брать из менеджера
             string strTelephone = "________";
@@ -889,7 +889,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             message.Append(MessageTextGenerationController.GetLongFoundation(messageSettings, manProcRow, debtorRow, manager, true));
             message.Append(Environment.NewLine);
             // The title is built in the nominative case because it is the subject of "уведомляет".
-            message.AppendFormat("Настоящим {0} уведомляет о проведении собрания кредиторов ", ManagerTitleController.GetTitle(manProcRow, Padezh.Именительный, false, false, true));
+            message.AppendFormat("Настоящим {0} уведомляет о проведении собрания кредиторов ", ManagerTitleController.GetTitle(manProcRow, Padezh.Nominative, false, false, true));
             message.Append(debtorRow.name);
             message.Append(" в форме заочного голосования.");
             if (assemblyRow.is_repeated)
@@ -962,7 +962,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             string managerINN = manager.IsinnNull() ? "____________" : manager.inn;
             string managerSNILS = manager.IssnilsNull() ? "________________" : ManagerProcedureBO.GetSnilsWithMask(manager.snils);
             string managerAddress = manager.Isc_addressNull() ? "____________" : manager.c_address;
-            string managerCompanyName = manager.IsmemberofNull() ? "____________" : ManagerBO.GetSroNameToPadezh(manager.memberof, Padezh.Предложный);
+            string managerCompanyName = manager.IsmemberofNull() ? "____________" : ManagerBO.GetSroNameToPadezh(manager.memberof, Padezh.PrepositionalNoPreposition);
             string managerCompanyOGRN = manager.Issro_ogrnNull() ? "________________" : manager.sro_ogrn;
             string managerCompanyINN = manager.Issro_innNull() ? "____________" : manager.sro_inn;
             string managerCompanyAddress = manager.Issro_addressNull() ? "____________" : manager.sro_address;
@@ -980,8 +980,8 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             DeclensionFIOInfo debtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow, null, null);
             // Despite the name, this holds the nominative form of the name.
-            String debtorFIORod = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.Именительный);
-            String debtorFIODat = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.Предложный);
+            String debtorFIORod = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.Nominative);
+            String debtorFIODat = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.PrepositionalNoPreposition);
 
             ManagerProcedureType procedureType = DBCommon.GetProcedureType(managerProc.procedure_id, null);
 
@@ -1041,11 +1041,11 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                 debtorProp = debtorName + " (ОГРН " + debtorOGRN + ", ИНН " + debtorINN + ", адрес: " + debtorAddress + ") ";
             }
 
-            String manProcText = ManagerTitleController.GetTitle(managerProc, Padezh.Родительный, false, false, true);
-            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Именительный, false, true, true);
+            String manProcText = ManagerTitleController.GetTitle(managerProc, Padezh.Genitive, false, false, true);
+            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, true, true);
             // The title form is switched by whether the manager foundation is empty, that is, when
             // the appointment matched the start decision.
-            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Дательный, managerFoundation.Length == 0, false, true);
+            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Dative, managerFoundation.Length == 0, false, true);
 
             // An empty suffix gives "утвержден" when manager.sex is true, and "а" gives
             // "утверждена" otherwise.
@@ -1207,18 +1207,18 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             StringBuilder message = new StringBuilder();
             // Наименование должности руководителя управлющей организации в соответствующем падеже и его инициалы или фамилия, имя, отчество
-            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Именительный, false, true, true);
+            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, true, true);
             // Наименование должности руководителя управлющей организации в соответствующем падеже и его инициалы или фамилия, имя, отчество
-            String managerHimUs = ManagerTitleController.GetTitle(managerProc, Padezh.Дательный, false, true, true);
+            String managerHimUs = ManagerTitleController.GetTitle(managerProc, Padezh.Dative, false, true, true);
 
             String deptorName = String.Empty;
             if (DeptorBO.IsPhysical(deptor))
             {
-                deptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.Предложный);
+                deptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.PrepositionalNoPreposition);
             }
             else
             {
-                deptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.Предложный);
+                deptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
             }
 
             message.Append(MessageTextGenerationController.GetLongFoundation(messageSettings, managerProc, deptor, manager, true));
@@ -1294,7 +1294,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             StringBuilder message = new StringBuilder();
 
-            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Именительный, false, true, true);
+            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, true, true);
 
             String shortDeptorName = deptor.IsnameNull() ? "____________" : deptor.name;
 
@@ -1306,7 +1306,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             // failed one.
             shortMessage += assemblyRow.done ? "на заседании комитета кредиторов " : "заседание комитета кредиторов ";
 
-            String debtorDeclension = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.Предложный);
+            String debtorDeclension = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.PrepositionalNoPreposition);
 
             // For these procedure short names, the stored debtor name is replaced by the declined
             // full name.
@@ -1357,7 +1357,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             StringBuilder message = new StringBuilder();
 
-            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Именительный, false, true, true);
+            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, true, true);
 
             ManagerProcedureType procType = ManagerTitleController.GetProcedureType(managerProc);
 
@@ -1367,15 +1367,15 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             // The heading always declines the stored debtor name. The citizen-specific name form
             // computed below is used only in the documents paragraph.
-            message.Append(Environment.NewLine + "Настоящим " + managerName + " уведомляет о проведении собрания работников, бывших работников " + OBVEVO.Common.StringUtils.GetTextToPadezh(deptor.name, Padezh.Предложный) + " в форме заочного голосования. Повестка дня собрания: " + Environment.NewLine);
+            message.Append(Environment.NewLine + "Настоящим " + managerName + " уведомляет о проведении собрания работников, бывших работников " + OBVEVO.Common.StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition) + " в форме заочного голосования. Повестка дня собрания: " + Environment.NewLine);
 
             if (procType.Equals(ManagerProcedureType.DebtRestructuring) || procType.Equals(ManagerProcedureType.PropertyRealization))
             {
-                shortDeptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.Предложный);
+                shortDeptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.PrepositionalNoPreposition);
             }
             else
             {
-                shortDeptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.Предложный);
+                shortDeptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
             }
 
             message.Append(GetAgendaText(meeting)
@@ -1411,7 +1411,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             StringBuilder message = new StringBuilder();
 
-            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Именительный, false, true, true);
+            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, true, true);
 
             String shortDeptorName = String.Empty;
 
@@ -1419,11 +1419,11 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             if (procType.Equals(ManagerProcedureType.DebtRestructuring) || procType.Equals(ManagerProcedureType.PropertyRealization))
             {
-                shortDeptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.Предложный);
+                shortDeptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.PrepositionalNoPreposition);
             }
             else
             {
-                shortDeptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.Предложный);
+                shortDeptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
             }
 
             message.Append(MessageTextGenerationController.GetLongFoundation(messageSettings, managerProc, deptor, manager, true));
@@ -1496,7 +1496,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             string managerINN = manager.IsinnNull() ? "____________" : manager.inn;
             string managerSNILS = manager.IssnilsNull() ? "________________" : ManagerProcedureBO.GetSnilsWithMask(manager.snils);
             string managerAddress = manager.Isc_addressNull() ? "____________" : manager.c_address;
-            string managerCompanyName = manager.IsmemberofNull() ? "____________" : ManagerBO.GetSroNameToPadezh(manager.memberof, Padezh.Предложный);
+            string managerCompanyName = manager.IsmemberofNull() ? "____________" : ManagerBO.GetSroNameToPadezh(manager.memberof, Padezh.PrepositionalNoPreposition);
             string managerCompanyOGRN = manager.Issro_ogrnNull() ? "________________" : manager.sro_ogrn;
             string managerCompanyINN = manager.Issro_innNull() ? "____________" : manager.sro_inn;
             string managerCompanyAddress = manager.Issro_addressNull() ? "____________" : manager.sro_address;
@@ -1512,8 +1512,8 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             DeptorDS.DeptorRow debtorRow = deptor;
 
             DeclensionFIOInfo debtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow, null, null);
-            String debtorFIORod = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.Именительный);
-            String debtorFIODat = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.Предложный);
+            String debtorFIORod = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.Nominative);
+            String debtorFIODat = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.PrepositionalNoPreposition);
 
             ManagerProcedureType procedureType = DBCommon.GetProcedureType(managerProc.procedure_id, null);
 
@@ -1566,9 +1566,9 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                 debtorProp = debtorName + " (ОГРН " + debtorOGRN + ", ИНН " + debtorINN + ", адрес: " + debtorAddress + ") ";
             }
 
-            String managerAddress2 = ManagerTitleController.GetTitle(managerProc, Padezh.Родительный, false, false, true);
-            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Именительный, false, true, true);
-            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Дательный, managerFoundation.Length == 0, false, true);
+            String managerAddress2 = ManagerTitleController.GetTitle(managerProc, Padezh.Genitive, false, false, true);
+            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, true, true);
+            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Dative, managerFoundation.Length == 0, false, true);
             
             managerFoundation.AppendFormat("{0} утвержден{1} ", managerFIO2, (manager.sex ? string.Empty : "а"));
 
@@ -1712,14 +1712,14 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             String shortDeptorName = String.Empty;
             if (procType.Equals(ManagerProcedureType.DebtRestructuring) || procType.Equals(ManagerProcedureType.PropertyRealization))
             {
-                shortDeptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.Предложный);
+                shortDeptorName = DeclensionExtensions.FormatFioInfoInCase(DebtorDeclension.GetNameDeclension(deptor, null, null), Padezh.PrepositionalNoPreposition);
             }
             else
             {
-                shortDeptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.Предложный);
+                shortDeptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
             }
 
-            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Именительный, false, false, true);
+            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, false, true);
 
             message.Append(MessageTextGenerationController.GetLongFoundation(messageSettings, managerProc, deptor, manager, true));
 
@@ -1811,7 +1811,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             string managerINN = manager.IsinnNull() ? "____________" : manager.inn;
             string managerSNILS = manager.IssnilsNull() ? "________________" : ManagerProcedureBO.GetSnilsWithMask(manager.snils);
             string managerAddress = manager.Isc_addressNull() ? "____________" : manager.c_address;
-            string managerCompanyName = manager.IsmemberofNull() ? "____________" : ManagerBO.GetSroNameToPadezh(manager.memberof, Padezh.Предложный);
+            string managerCompanyName = manager.IsmemberofNull() ? "____________" : ManagerBO.GetSroNameToPadezh(manager.memberof, Padezh.PrepositionalNoPreposition);
             string managerCompanyOGRN = manager.Issro_ogrnNull() ? "________________" : manager.sro_ogrn;
             string managerCompanyINN = manager.Issro_innNull() ? "____________" : manager.sro_inn;
             string managerCompanyAddress = manager.Issro_addressNull() ? "____________" : manager.sro_address;
@@ -1829,9 +1829,9 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             debtorProp = debtorName + " (ОГРН " + debtorOGRN + ", ИНН " + debtorINN + ", адрес: " + debtorAddress + ") ";
 
-            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Именительный, false, false, true);
-            String managerAddress2 = ManagerTitleController.GetTitle(managerProc, Padezh.Родительный, false, false, true);
-            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Дательный, managerFoundation.Length == 0, false, true);
+            String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, false, true);
+            String managerAddress2 = ManagerTitleController.GetTitle(managerProc, Padezh.Genitive, false, false, true);
+            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Dative, managerFoundation.Length == 0, false, true);
             
             managerFoundation.AppendFormat("{0} утвержден{1} ", managerFIO2, (manager.sex ? string.Empty : "а"));
 

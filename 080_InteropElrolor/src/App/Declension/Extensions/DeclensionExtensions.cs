@@ -27,21 +27,21 @@ namespace App.Declension.Extensions
             return string.Join(" ", list);
         }
 
-        public static string FormatFioInfoInCase(this DeclensionFIOInfo name, Padezh case_declension = Padezh.Именительный)
+        public static string FormatFioInfoInCase(this DeclensionFIOInfo name, Padezh case_declension = Padezh.Nominative)
         {
             switch (case_declension)
             {
-                case Padezh.Именительный:
+                case Padezh.Nominative:
                     return FormatFio(name.Nominative);
-                case Padezh.Родительный:
+                case Padezh.Genitive:
                     return FormatFio(name.Genitive);
-                case Padezh.Дательный:
+                case Padezh.Dative:
                     return FormatFio(name.Dative);
-                case Padezh.Винительный:
+                case Padezh.Accusative:
                     return FormatFio(name.Accusative);
-                case Padezh.Творительный:
+                case Padezh.Ablative:
                     return FormatFio(name.Ablative);
-                case Padezh.Предложный:
+                case Padezh.PrepositionalNoPreposition:
                     return FormatFio(name.Prepositional);
                 default:
                     return string.Empty;
