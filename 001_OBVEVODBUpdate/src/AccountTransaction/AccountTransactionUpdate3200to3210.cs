@@ -11,7 +11,7 @@ using log4net;
 namespace OBVEVO.DBUpdate.AccountTransaction
 {
     /// <summary>
-    /// Upgrade step that works on accounts of the realization-proceeds group. It runs on a
+    /// Upgrade step that works on accounts of the pledge group (sale proceeds of pledged property). It runs on a
     /// connection and transaction owned by the caller, and it never commits or rolls back itself.
     /// </summary>
     public class AccountTransactionUpdate3200to3210
@@ -58,7 +58,7 @@ namespace OBVEVO.DBUpdate.AccountTransaction
             try
             {
                 AccountDS accountDS = new AccountDS();
-                this.FillAccounts(accountDS, AccountingGroupsEnum.RealizationProceeds);
+                this.FillAccounts(accountDS, AccountingGroupsEnum.Mortgage);
                 this.FillTransactions(accountDS);
                 LinkTransactionsToDeptorAccounts(accountDS);
                 MoveManagementAmountsToStartingBalance(accountDS);
@@ -86,7 +86,7 @@ namespace OBVEVO.DBUpdate.AccountTransaction
                     List<AccountDS.AccountTransactionRow> list =
                         (from row in accountDS.AccountTransaction
                          where row.account_id == account.account_id
-                            && row.transaction_type != (int) TransactionTypes.Menagement
+                            && row.transaction_type != (int) DBCommon.AccountingTypeEnum.Zero
                             && row.Isdeptor_account_idNull()
                          select row
                             ).ToList<AccountDS.AccountTransactionRow>();
@@ -172,7 +172,7 @@ namespace OBVEVO.DBUpdate.AccountTransaction
                     AccountDS.AccountTransactionRow accountTransactionRow =
                         (from row in accountDS.AccountTransaction
                          where row.account_id == account.account_id
-                         where row.transaction_type == (int)TransactionTypes.Menagement
+                         where row.transaction_type == (int)DBCommon.AccountingTypeEnum.Zero
                          select row
                         ).FirstOrDefault<AccountDS.AccountTransactionRow>();
                     // Null or zero amounts are skipped, so an account that is already zero is

@@ -43,11 +43,11 @@ namespace OBVEVO.DBUpdate.AccountUpdate
                     // Matching is by exact account name; any account with another name keeps its
                     // current group.
                     if (accountRow.account_name == "Собственные средства АУ")
-                        accountRow.account_group = (int)AccountBO.AccountGroups.Self;
+                        accountRow.account_group = (int)GARTARO.Domain.AccountingGroupsEnum.OwnFoundsAU;
                     else if (accountRow.account_name == "Основной")
-                        accountRow.account_group = (int)AccountBO.AccountGroups.Main;
+                        accountRow.account_group = (int)GARTARO.Domain.AccountingGroupsEnum.DebtorsFounds;
                     else if (accountRow.account_name == "Касса")
-                        accountRow.account_group = (int)AccountBO.AccountGroups.Cash;
+                        accountRow.account_group = (int)GARTARO.Domain.AccountingGroupsEnum.Cashbox;
                 }
 
             // Must run before the new rows are added, because this call writes only rows marked
@@ -140,7 +140,7 @@ namespace OBVEVO.DBUpdate.AccountUpdate
             newAccountRow.manproc_id = manprocId;
             newAccountRow.inreport = true;
             newAccountRow.account_name = "Задатки";
-            newAccountRow.account_group = (int)AccountBO.AccountGroups.Claims;
+            newAccountRow.account_group = (int)GARTARO.Domain.AccountingGroupsEnum.Makings;
             accountDS.Account.AddAccountRow(newAccountRow);
 
             this.InsertAccount(dbConnection, updateTrans, accountDS);
@@ -154,7 +154,7 @@ namespace OBVEVO.DBUpdate.AccountUpdate
             newAccountRow.manproc_id = manprocId;
             newAccountRow.inreport = true;
             newAccountRow.account_name = "Залоговый";
-            newAccountRow.account_group = (int)AccountBO.AccountGroups.Pledge;
+            newAccountRow.account_group = (int)GARTARO.Domain.AccountingGroupsEnum.Mortgage;
             accountDS.Account.AddAccountRow(newAccountRow);
 
             this.InsertAccount(dbConnection, updateTrans, accountDS);
@@ -297,7 +297,7 @@ namespace OBVEVO.DBUpdate.AccountUpdate
             newRow.amount = 0;
             newRow.transaction_date = DateTime.Now;
             newRow.payment_date = DateTime.Now;
-            newRow.transaction_type = (int)AccountTransactionBO.AccountTransactionTypes.Initial;
+            newRow.transaction_type = (int)DBCommon.AccountingTypeEnum.Zero;
             newRow.transaction_id = Guid.NewGuid();
             newRow.date_created = DateTime.Now;
             retDS.AccountTransaction.AddAccountTransactionRow(newRow);

@@ -6,7 +6,6 @@ using OBVEVO.Data.BO.FA;
 using OBVEVO.Data;
 using System.Diagnostics;
 using OBVEVO.Common;
-using OBVEVO.Common.CS.Services;
 namespace OBVEVO.DBUpdate.FaUpdate
 {
 	/// <summary>

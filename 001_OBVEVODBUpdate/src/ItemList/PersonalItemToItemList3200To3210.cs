@@ -373,7 +373,7 @@ namespace OBVEVO.DBUpdate.ItemList
             // The group range check must stay in step with the group > 7 check in the per-item
             // overload, which fills group_id only in that case.
             if (group <= 8)
-                itemList.group_id = DBCommon.GetPersonalItemGroupId(group);
+                itemList.group_id = DBCommon.GetPersonalItemGroupId((DBCommon.SystemPersonalItemGroups)group);
             else
                 itemList.group_id = new Guid(group_id); 
             itemList.item_number = item_number;
@@ -418,13 +418,13 @@ namespace OBVEVO.DBUpdate.ItemList
         {
             try
             {
-                double price_balance = BankDomain.Common.Convert.ToDouble(item, "cost");
-                double price_permanent = BankDomain.Common.Convert.ToDouble(item, "cost_FU");
-                double price_estimation = BankDomain.Common.Convert.ToDouble(item, "cost_appraiser");
-                string name = BankDomain.Common.Convert.ToString(item, "name");
-                string report_string = BankDomain.Common.Convert.ToString(item, "report_string");
-                int group = BankDomain.Common.Convert.ToInt32(item, "group");
-                string inventory_report = BankDomain.Common.Convert.ToString(item, "inventory_report"); 
+                double price_balance = item.GetDouble("cost");
+                double price_permanent = item.GetDouble("cost_FU");
+                double price_estimation = item.GetDouble("cost_appraiser");
+                string name = item.GetString("name");
+                string report_string = item.GetString("report_string");
+                int group = item.GetInt("group");
+                string inventory_report = item.GetString("inventory_report"); 
                 string groupId = string.Empty;
 
                 // JSON group 7 and below are built-in groups, which map by number and need no

@@ -14,7 +14,6 @@ using OBVEVO.Data.BO;
 using OBVEVO.Data.CreditorRegistryDSTableAdapters;
 using OBVEVO.Domain;
 using OBVEVO.Data.CS;
-using OBVEVO.Data.Npg;
 using System.Xml;
 using log4net.Config;
 using System.IO;

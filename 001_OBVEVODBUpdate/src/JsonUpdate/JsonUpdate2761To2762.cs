@@ -7,7 +7,6 @@ using System.Reflection;
 using System.Web.Script.Serialization;
 using log4net;
 using OBVEVO.Data;
-using OBVEVO.DBUpdate.Utils;
 
 #endregion
 

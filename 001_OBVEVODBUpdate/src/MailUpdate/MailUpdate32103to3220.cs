@@ -5,7 +5,7 @@ using System.Linq;
 using System.Text;
 using OBVEVO.Common;
 using OBVEVO.Data;
-using OBVEVO.Data.DBCommon;
+using static OBVEVO.Data.DBCommon;
 using OBVEVO.Data.DAO.Mail;
 using log4net;
 

@@ -5,7 +5,9 @@ using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Data.BO.Mail;
+using GARTARO.NameDeclension.Core;
 using log4net;
+using OBVEVO.Domain.Declension;
 
 namespace OBVEVO.DBUpdate.MailUpdate
 {
@@ -255,7 +257,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                         string.Format(
                             "{0} направлен запрос об имеющемся имуществе должника руководителю должника {1}</td>",
                             !mail.Issend_dateNull() ? mail.send_date.ToShortDateString() : String.Empty,
-                            StringUtils.GetTextToPadezh(mail.sender, Padezh.ИменительныйПадеж)).Trim();
+                            DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.Nominative)).Trim();
                 }
             }
             else
@@ -268,7 +270,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                                               mail.IssenderNull() ? String.Empty : "в",
                                               mail.IssenderNull()
                                                   ? String.Empty
-                                                  : StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный))
+                                                  : DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition))
                                               .Trim();
             }
 
@@ -305,10 +307,10 @@ namespace OBVEVO.DBUpdate.MailUpdate
             switch (typeRequest)
             {
                 case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Rospatent:
-                    reportString = string.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты интеллектуальной деятельности в {0}", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
+                    reportString = string.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты интеллектуальной деятельности в {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
                     break;
                 case OBVEVO.Domain.PacketRequest.RequestTypeEnum.BankRequest:
-                    reportString = string.Format("Направлен запрос в {0} о наличии денежных средств на счете", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
+                    reportString = string.Format("Направлен запрос в {0} о наличии денежных средств на счете", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
                     break;
                 case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Director:
                     if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
@@ -323,7 +325,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                     }
                     else
                     {
-                        reportString = string.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", StringUtils.GetTextToPadezh(mail.sender, Padezh.ИменительныйПадеж));
+                        reportString = string.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.Nominative));
                     }
                     break;
                 case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Debtor:
@@ -351,14 +353,14 @@ namespace OBVEVO.DBUpdate.MailUpdate
                     // throw here.
                     if (!string.IsNullOrEmpty(mail.sender.Trim()))
                     {
-                        reportString += string.Format(" в {0}", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
+                        reportString += string.Format(" в {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
                     }
                     break;
                 default:
                     reportString = "Направлен запрос об имеющемся имуществе должника";
                     if (!string.IsNullOrEmpty(mail.sender.Trim()))
                     {
-                        reportString += string.Format(" в {0}", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
+                        reportString += string.Format(" в {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
                     }
                     break;
             }
@@ -412,7 +414,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
             {
                 reportString = string.Format("{0} получен ответ от {1}{2}",
                     !mail.Isreceipt_dateNull() ? mail.receipt_date.ToShortDateString() : String.Empty,
-                    StringUtils.GetTextToPadezh(mail.sender, Padezh.Родительный),
+                    DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.Genitive),
                     !mail.IsnotesNull() ? ", который содержит следующие сведения: " + mail.notes : String.Empty)
                                            .Trim();
             }

@@ -44,13 +44,13 @@ namespace OBVEVO.DBUpdate.ManagerProcedureUpdate
             //Получаем собрание по дате из manprocdedure 
             if(!row.Isassembly_dateNull())
             {
-                ds = AssemblyBO.GetByDate(row.manproc_id, row.assembly_date, AssemblyType.Meeting);
+                ds = AssemblyBO.GetByDate(row.manproc_id, row.assembly_date, AssemblyType.Creditors);
             }
 
             //Получаем заседание по дате из manprocedure
             if (!row.Isassembly_builder_dateNull())
             {
-                ds = AssemblyBO.GetByDate(row.manproc_id, row.assembly_builder_date, AssemblyType.Creditor);
+                ds = AssemblyBO.GetByDate(row.manproc_id, row.assembly_builder_date, AssemblyType.Builders);
             }
 
             // Only the first matching assembly is used; with no match, nothing is changed.

@@ -314,7 +314,7 @@ Partial Public Class BuildingDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddBuildingRow(ByVal address As String, ByVal author As System.Guid, ByVal building_id As System.Guid, ByVal building_rest As Integer, ByVal building_sum As Decimal, ByVal city As String, ByVal fulladdress As String, ByVal manproc_id As System.Guid, ByVal name As String, ByVal number As Integer, ByVal post_index As String, ByVal province As String) As BuildingRow
+        Public Overloads Function AddBuildingRow(ByVal address As String, ByVal author As System.Guid, ByVal building_id As System.Guid, ByVal building_rest As Decimal, ByVal building_sum As Decimal, ByVal city As String, ByVal fulladdress As String, ByVal manproc_id As System.Guid, ByVal name As String, ByVal number As Integer, ByVal post_index As String, ByVal province As String) As BuildingRow
             Dim rowBuildingRow As BuildingRow = CType(Me.NewRow,BuildingRow)
             rowBuildingRow.ItemArray = New Object() {address, author, building_id, building_rest, building_sum, city, fulladdress, manproc_id, name, number, post_index, province}
             Me.Rows.Add(rowBuildingRow)
@@ -352,7 +352,7 @@ Partial Public Class BuildingDS
             Me.Columns.Add(Me.columnauthor)
             Me.columnbuilding_id = New System.Data.DataColumn("building_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnbuilding_id)
-            Me.columnbuilding_rest = New System.Data.DataColumn("building_rest", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.columnbuilding_rest = New System.Data.DataColumn("building_rest", GetType(Decimal), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnbuilding_rest)
             Me.columnbuilding_sum = New System.Data.DataColumn("building_sum", GetType(Decimal), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnbuilding_sum)
@@ -467,10 +467,10 @@ Partial Public Class BuildingDS
             End Set
         End Property
         
-        Public Property building_rest() As Integer
+        Public Property building_rest() As Decimal
             Get
                 Try 
-                    Return CType(Me(Me.tableBuilding.building_restColumn),Integer)
+                    Return CType(Me(Me.tableBuilding.building_restColumn),Decimal)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -424,7 +424,7 @@ Partial Public Class DeptorAccountDS
                     ByVal account_contact_id As System.Guid,  _
                     ByVal account_form As String,  _
                     ByVal account_note As String,  _
-                    ByVal account_type As Integer,  _
+                    ByVal account_type As Long,  _
                     ByVal balance_on_date As Date,  _
                     ByVal bank_a_address As String,  _
                     ByVal bank_city As String,  _
@@ -498,7 +498,7 @@ Partial Public Class DeptorAccountDS
             Me.Columns.Add(Me.columnaccount_form)
             Me.columnaccount_note = New System.Data.DataColumn("account_note", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnaccount_note)
-            Me.columnaccount_type = New System.Data.DataColumn("account_type", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.columnaccount_type = New System.Data.DataColumn("account_type", GetType(Long), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnaccount_type)
             Me.columnbalance_on_date = New System.Data.DataColumn("balance_on_date", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnbalance_on_date)
@@ -661,10 +661,10 @@ Partial Public Class DeptorAccountDS
             End Set
         End Property
         
-        Public Property account_type() As Integer
+        Public Property account_type() As Long
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorAccount.account_typeColumn),Integer)
+                    Return CType(Me(Me.tableDeptorAccount.account_typeColumn),Long)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -739,71 +739,71 @@ Partial Public Class FInanalizDataNbDS
         End Sub
         
         Public Overloads Function AddFinanalizDataNbRow( _
-                    ByVal b1100 As Decimal,  _
-                    ByVal b1110 As Decimal,  _
-                    ByVal b1120 As Decimal,  _
-                    ByVal b1130 As Decimal,  _
-                    ByVal b1140 As Decimal,  _
-                    ByVal b1150 As Decimal,  _
-                    ByVal b1160 As Decimal,  _
-                    ByVal b1170 As Decimal,  _
-                    ByVal b1180 As Decimal,  _
-                    ByVal b1190 As Decimal,  _
-                    ByVal b1200 As Decimal,  _
-                    ByVal b1210 As Decimal,  _
-                    ByVal b1220 As Decimal,  _
-                    ByVal b1230 As Decimal,  _
-                    ByVal b1240 As Decimal,  _
-                    ByVal b1250 As Decimal,  _
-                    ByVal b1260 As Decimal,  _
-                    ByVal b1300 As Decimal,  _
-                    ByVal b1310 As Decimal,  _
-                    ByVal b1320 As Decimal,  _
-                    ByVal b1340 As Decimal,  _
-                    ByVal b1350 As Decimal,  _
-                    ByVal b1360 As Decimal,  _
-                    ByVal b1370 As Decimal,  _
-                    ByVal b1400 As Decimal,  _
-                    ByVal b1410 As Decimal,  _
-                    ByVal b1420 As Decimal,  _
-                    ByVal b1430 As Decimal,  _
-                    ByVal b1450 As Decimal,  _
-                    ByVal b1500 As Decimal,  _
-                    ByVal b1510 As Decimal,  _
-                    ByVal b1520 As Decimal,  _
-                    ByVal b1530 As Decimal,  _
-                    ByVal b1540 As Decimal,  _
-                    ByVal b1550 As Decimal,  _
+                    ByVal b1100 As Double,  _
+                    ByVal b1110 As Double,  _
+                    ByVal b1120 As Double,  _
+                    ByVal b1130 As Double,  _
+                    ByVal b1140 As Double,  _
+                    ByVal b1150 As Double,  _
+                    ByVal b1160 As Double,  _
+                    ByVal b1170 As Double,  _
+                    ByVal b1180 As Double,  _
+                    ByVal b1190 As Double,  _
+                    ByVal b1200 As Double,  _
+                    ByVal b1210 As Double,  _
+                    ByVal b1220 As Double,  _
+                    ByVal b1230 As Double,  _
+                    ByVal b1240 As Double,  _
+                    ByVal b1250 As Double,  _
+                    ByVal b1260 As Double,  _
+                    ByVal b1300 As Double,  _
+                    ByVal b1310 As Double,  _
+                    ByVal b1320 As Double,  _
+                    ByVal b1340 As Double,  _
+                    ByVal b1350 As Double,  _
+                    ByVal b1360 As Double,  _
+                    ByVal b1370 As Double,  _
+                    ByVal b1400 As Double,  _
+                    ByVal b1410 As Double,  _
+                    ByVal b1420 As Double,  _
+                    ByVal b1430 As Double,  _
+                    ByVal b1450 As Double,  _
+                    ByVal b1500 As Double,  _
+                    ByVal b1510 As Double,  _
+                    ByVal b1520 As Double,  _
+                    ByVal b1530 As Double,  _
+                    ByVal b1540 As Double,  _
+                    ByVal b1550 As Double,  _
                     ByVal b1600 As Double,  _
                     ByVal b1700 As Double,  _
-                    ByVal b2100 As Decimal,  _
-                    ByVal b2110 As Decimal,  _
-                    ByVal b2120 As Decimal,  _
-                    ByVal b2200 As Decimal,  _
-                    ByVal b2210 As Decimal,  _
-                    ByVal b2220 As Decimal,  _
-                    ByVal b2300 As Decimal,  _
-                    ByVal b2310 As Decimal,  _
-                    ByVal b2320 As Decimal,  _
-                    ByVal b2330 As Decimal,  _
-                    ByVal b2340 As Decimal,  _
-                    ByVal b2350 As Decimal,  _
-                    ByVal b2400 As Decimal,  _
-                    ByVal b2410 As Decimal,  _
-                    ByVal b2421 As Decimal,  _
-                    ByVal b2430 As Decimal,  _
-                    ByVal b2450 As Decimal,  _
-                    ByVal b2460 As Decimal,  _
-                    ByVal b2500 As Decimal,  _
-                    ByVal b2510 As Decimal,  _
-                    ByVal b2520 As Decimal,  _
-                    ByVal b2900 As Decimal,  _
-                    ByVal b2910 As Decimal,  _
-                    ByVal cr90 As String,  _
+                    ByVal b2100 As Double,  _
+                    ByVal b2110 As Double,  _
+                    ByVal b2120 As Double,  _
+                    ByVal b2200 As Double,  _
+                    ByVal b2210 As Double,  _
+                    ByVal b2220 As Double,  _
+                    ByVal b2300 As Double,  _
+                    ByVal b2310 As Double,  _
+                    ByVal b2320 As Double,  _
+                    ByVal b2330 As Double,  _
+                    ByVal b2340 As Double,  _
+                    ByVal b2350 As Double,  _
+                    ByVal b2400 As Double,  _
+                    ByVal b2410 As Double,  _
+                    ByVal b2421 As Double,  _
+                    ByVal b2430 As Double,  _
+                    ByVal b2450 As Double,  _
+                    ByVal b2460 As Double,  _
+                    ByVal b2500 As Double,  _
+                    ByVal b2510 As Double,  _
+                    ByVal b2520 As Double,  _
+                    ByVal b2900 As Double,  _
+                    ByVal b2910 As Double,  _
+                    ByVal cr90 As Double,  _
                     ByVal data_id As System.Guid,  _
                     ByVal date_pick As Date,  _
                     ByVal finanaliz_id As System.Guid,  _
-                    ByVal lease As String) As FinanalizDataNbRow
+                    ByVal lease As Double) As FinanalizDataNbRow
             Dim rowFinanalizDataNbRow As FinanalizDataNbRow = CType(Me.NewRow,FinanalizDataNbRow)
             rowFinanalizDataNbRow.ItemArray = New Object() {b1100, b1110, b1120, b1130, b1140, b1150, b1160, b1170, b1180, b1190, b1200, b1210, b1220, b1230, b1240, b1250, b1260, b1300, b1310, b1320, b1340, b1350, b1360, b1370, b1400, b1410, b1420, b1430, b1450, b1500, b1510, b1520, b1530, b1540, b1550, b1600, b1700, b2100, b2110, b2120, b2200, b2210, b2220, b2300, b2310, b2320, b2330, b2340, b2350, b2400, b2410, b2421, b2430, b2450, b2460, b2500, b2510, b2520, b2900, b2910, cr90, data_id, date_pick, finanaliz_id, lease}
             Me.Rows.Add(rowFinanalizDataNbRow)
@@ -888,127 +888,127 @@ Partial Public Class FInanalizDataNbDS
         End Sub
         
         Private Sub InitClass()
-            Me.columnb1100 = New System.Data.DataColumn("b1100", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1100 = New System.Data.DataColumn("b1100", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1100)
-            Me.columnb1110 = New System.Data.DataColumn("b1110", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1110 = New System.Data.DataColumn("b1110", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1110)
-            Me.columnb1120 = New System.Data.DataColumn("b1120", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1120 = New System.Data.DataColumn("b1120", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1120)
-            Me.columnb1130 = New System.Data.DataColumn("b1130", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1130 = New System.Data.DataColumn("b1130", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1130)
-            Me.columnb1140 = New System.Data.DataColumn("b1140", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1140 = New System.Data.DataColumn("b1140", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1140)
-            Me.columnb1150 = New System.Data.DataColumn("b1150", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1150 = New System.Data.DataColumn("b1150", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1150)
-            Me.columnb1160 = New System.Data.DataColumn("b1160", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1160 = New System.Data.DataColumn("b1160", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1160)
-            Me.columnb1170 = New System.Data.DataColumn("b1170", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1170 = New System.Data.DataColumn("b1170", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1170)
-            Me.columnb1180 = New System.Data.DataColumn("b1180", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1180 = New System.Data.DataColumn("b1180", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1180)
-            Me.columnb1190 = New System.Data.DataColumn("b1190", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1190 = New System.Data.DataColumn("b1190", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1190)
-            Me.columnb1200 = New System.Data.DataColumn("b1200", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1200 = New System.Data.DataColumn("b1200", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1200)
-            Me.columnb1210 = New System.Data.DataColumn("b1210", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1210 = New System.Data.DataColumn("b1210", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1210)
-            Me.columnb1220 = New System.Data.DataColumn("b1220", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1220 = New System.Data.DataColumn("b1220", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1220)
-            Me.columnb1230 = New System.Data.DataColumn("b1230", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1230 = New System.Data.DataColumn("b1230", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1230)
-            Me.columnb1240 = New System.Data.DataColumn("b1240", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1240 = New System.Data.DataColumn("b1240", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1240)
-            Me.columnb1250 = New System.Data.DataColumn("b1250", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1250 = New System.Data.DataColumn("b1250", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1250)
-            Me.columnb1260 = New System.Data.DataColumn("b1260", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1260 = New System.Data.DataColumn("b1260", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1260)
-            Me.columnb1300 = New System.Data.DataColumn("b1300", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1300 = New System.Data.DataColumn("b1300", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1300)
-            Me.columnb1310 = New System.Data.DataColumn("b1310", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1310 = New System.Data.DataColumn("b1310", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1310)
-            Me.columnb1320 = New System.Data.DataColumn("b1320", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1320 = New System.Data.DataColumn("b1320", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1320)
-            Me.columnb1340 = New System.Data.DataColumn("b1340", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1340 = New System.Data.DataColumn("b1340", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1340)
-            Me.columnb1350 = New System.Data.DataColumn("b1350", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1350 = New System.Data.DataColumn("b1350", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1350)
-            Me.columnb1360 = New System.Data.DataColumn("b1360", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1360 = New System.Data.DataColumn("b1360", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1360)
-            Me.columnb1370 = New System.Data.DataColumn("b1370", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1370 = New System.Data.DataColumn("b1370", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1370)
-            Me.columnb1400 = New System.Data.DataColumn("b1400", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1400 = New System.Data.DataColumn("b1400", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1400)
-            Me.columnb1410 = New System.Data.DataColumn("b1410", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1410 = New System.Data.DataColumn("b1410", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1410)
-            Me.columnb1420 = New System.Data.DataColumn("b1420", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1420 = New System.Data.DataColumn("b1420", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1420)
-            Me.columnb1430 = New System.Data.DataColumn("b1430", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1430 = New System.Data.DataColumn("b1430", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1430)
-            Me.columnb1450 = New System.Data.DataColumn("b1450", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1450 = New System.Data.DataColumn("b1450", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1450)
-            Me.columnb1500 = New System.Data.DataColumn("b1500", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1500 = New System.Data.DataColumn("b1500", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1500)
-            Me.columnb1510 = New System.Data.DataColumn("b1510", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1510 = New System.Data.DataColumn("b1510", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1510)
-            Me.columnb1520 = New System.Data.DataColumn("b1520", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1520 = New System.Data.DataColumn("b1520", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1520)
-            Me.columnb1530 = New System.Data.DataColumn("b1530", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1530 = New System.Data.DataColumn("b1530", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1530)
-            Me.columnb1540 = New System.Data.DataColumn("b1540", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1540 = New System.Data.DataColumn("b1540", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1540)
-            Me.columnb1550 = New System.Data.DataColumn("b1550", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb1550 = New System.Data.DataColumn("b1550", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1550)
             Me.columnb1600 = New System.Data.DataColumn("b1600", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1600)
             Me.columnb1700 = New System.Data.DataColumn("b1700", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb1700)
-            Me.columnb2100 = New System.Data.DataColumn("b2100", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2100 = New System.Data.DataColumn("b2100", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2100)
-            Me.columnb2110 = New System.Data.DataColumn("b2110", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2110 = New System.Data.DataColumn("b2110", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2110)
-            Me.columnb2120 = New System.Data.DataColumn("b2120", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2120 = New System.Data.DataColumn("b2120", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2120)
-            Me.columnb2200 = New System.Data.DataColumn("b2200", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2200 = New System.Data.DataColumn("b2200", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2200)
-            Me.columnb2210 = New System.Data.DataColumn("b2210", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2210 = New System.Data.DataColumn("b2210", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2210)
-            Me.columnb2220 = New System.Data.DataColumn("b2220", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2220 = New System.Data.DataColumn("b2220", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2220)
-            Me.columnb2300 = New System.Data.DataColumn("b2300", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2300 = New System.Data.DataColumn("b2300", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2300)
-            Me.columnb2310 = New System.Data.DataColumn("b2310", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2310 = New System.Data.DataColumn("b2310", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2310)
-            Me.columnb2320 = New System.Data.DataColumn("b2320", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2320 = New System.Data.DataColumn("b2320", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2320)
-            Me.columnb2330 = New System.Data.DataColumn("b2330", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2330 = New System.Data.DataColumn("b2330", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2330)
-            Me.columnb2340 = New System.Data.DataColumn("b2340", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2340 = New System.Data.DataColumn("b2340", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2340)
-            Me.columnb2350 = New System.Data.DataColumn("b2350", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2350 = New System.Data.DataColumn("b2350", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2350)
-            Me.columnb2400 = New System.Data.DataColumn("b2400", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2400 = New System.Data.DataColumn("b2400", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2400)
-            Me.columnb2410 = New System.Data.DataColumn("b2410", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2410 = New System.Data.DataColumn("b2410", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2410)
-            Me.columnb2421 = New System.Data.DataColumn("b2421", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2421 = New System.Data.DataColumn("b2421", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2421)
-            Me.columnb2430 = New System.Data.DataColumn("b2430", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2430 = New System.Data.DataColumn("b2430", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2430)
-            Me.columnb2450 = New System.Data.DataColumn("b2450", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2450 = New System.Data.DataColumn("b2450", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2450)
-            Me.columnb2460 = New System.Data.DataColumn("b2460", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2460 = New System.Data.DataColumn("b2460", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2460)
-            Me.columnb2500 = New System.Data.DataColumn("b2500", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2500 = New System.Data.DataColumn("b2500", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2500)
-            Me.columnb2510 = New System.Data.DataColumn("b2510", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2510 = New System.Data.DataColumn("b2510", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2510)
-            Me.columnb2520 = New System.Data.DataColumn("b2520", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2520 = New System.Data.DataColumn("b2520", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2520)
-            Me.columnb2900 = New System.Data.DataColumn("b2900", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2900 = New System.Data.DataColumn("b2900", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2900)
-            Me.columnb2910 = New System.Data.DataColumn("b2910", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnb2910 = New System.Data.DataColumn("b2910", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb2910)
-            Me.columncr90 = New System.Data.DataColumn("cr90", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columncr90 = New System.Data.DataColumn("cr90", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncr90)
             Me.columndata_id = New System.Data.DataColumn("data_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndata_id)
@@ -1016,7 +1016,7 @@ Partial Public Class FInanalizDataNbDS
             Me.Columns.Add(Me.columndate_pick)
             Me.columnfinanaliz_id = New System.Data.DataColumn("finanaliz_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnfinanaliz_id)
-            Me.columnlease = New System.Data.DataColumn("lease", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnlease = New System.Data.DataColumn("lease", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnlease)
         End Sub
         
@@ -1076,10 +1076,10 @@ Partial Public Class FInanalizDataNbDS
             Me.tableFinanalizDataNb = CType(Me.Table,FinanalizDataNbDataTable)
         End Sub
         
-        Public Property b1100() As Decimal
+        Public Property b1100() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1100Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1100Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1089,10 +1089,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1110() As Decimal
+        Public Property b1110() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1110Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1110Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1102,10 +1102,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1120() As Decimal
+        Public Property b1120() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1120Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1120Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1115,10 +1115,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1130() As Decimal
+        Public Property b1130() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1130Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1130Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1128,10 +1128,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1140() As Decimal
+        Public Property b1140() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1140Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1140Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1141,10 +1141,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1150() As Decimal
+        Public Property b1150() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1150Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1150Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1154,10 +1154,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1160() As Decimal
+        Public Property b1160() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1160Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1160Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1167,10 +1167,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1170() As Decimal
+        Public Property b1170() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1170Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1170Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1180,10 +1180,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1180() As Decimal
+        Public Property b1180() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1180Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1180Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1193,10 +1193,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1190() As Decimal
+        Public Property b1190() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1190Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1190Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1206,10 +1206,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1200() As Decimal
+        Public Property b1200() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1200Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1200Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1219,10 +1219,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1210() As Decimal
+        Public Property b1210() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1210Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1210Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1232,10 +1232,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1220() As Decimal
+        Public Property b1220() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1220Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1220Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1245,10 +1245,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1230() As Decimal
+        Public Property b1230() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1230Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1230Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1258,10 +1258,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1240() As Decimal
+        Public Property b1240() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1240Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1240Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1271,10 +1271,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1250() As Decimal
+        Public Property b1250() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1250Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1250Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1284,10 +1284,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1260() As Decimal
+        Public Property b1260() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1260Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1260Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1297,10 +1297,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1300() As Decimal
+        Public Property b1300() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1300Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1300Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1310,10 +1310,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1310() As Decimal
+        Public Property b1310() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1310Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1310Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1323,10 +1323,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1320() As Decimal
+        Public Property b1320() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1320Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1320Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1336,10 +1336,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1340() As Decimal
+        Public Property b1340() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1340Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1340Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1349,10 +1349,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1350() As Decimal
+        Public Property b1350() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1350Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1350Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1362,10 +1362,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1360() As Decimal
+        Public Property b1360() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1360Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1360Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1375,10 +1375,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1370() As Decimal
+        Public Property b1370() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1370Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1370Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1388,10 +1388,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1400() As Decimal
+        Public Property b1400() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1400Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1400Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1401,10 +1401,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1410() As Decimal
+        Public Property b1410() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1410Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1410Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1414,10 +1414,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1420() As Decimal
+        Public Property b1420() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1420Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1420Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1427,10 +1427,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1430() As Decimal
+        Public Property b1430() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1430Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1430Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1440,10 +1440,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1450() As Decimal
+        Public Property b1450() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1450Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1450Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1453,10 +1453,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1500() As Decimal
+        Public Property b1500() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1500Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1500Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1466,10 +1466,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1510() As Decimal
+        Public Property b1510() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1510Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1510Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1479,10 +1479,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1520() As Decimal
+        Public Property b1520() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1520Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1520Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1492,10 +1492,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1530() As Decimal
+        Public Property b1530() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1530Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1530Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1505,10 +1505,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1540() As Decimal
+        Public Property b1540() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1540Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1540Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1518,10 +1518,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b1550() As Decimal
+        Public Property b1550() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b1550Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b1550Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1557,10 +1557,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2100() As Decimal
+        Public Property b2100() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2100Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2100Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1570,10 +1570,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2110() As Decimal
+        Public Property b2110() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2110Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2110Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1583,10 +1583,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2120() As Decimal
+        Public Property b2120() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2120Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2120Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1596,10 +1596,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2200() As Decimal
+        Public Property b2200() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2200Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2200Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1609,10 +1609,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2210() As Decimal
+        Public Property b2210() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2210Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2210Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1622,10 +1622,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2220() As Decimal
+        Public Property b2220() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2220Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2220Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1635,10 +1635,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2300() As Decimal
+        Public Property b2300() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2300Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2300Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1648,10 +1648,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2310() As Decimal
+        Public Property b2310() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2310Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2310Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1661,10 +1661,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2320() As Decimal
+        Public Property b2320() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2320Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2320Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1674,10 +1674,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2330() As Decimal
+        Public Property b2330() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2330Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2330Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1687,10 +1687,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2340() As Decimal
+        Public Property b2340() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2340Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2340Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1700,10 +1700,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2350() As Decimal
+        Public Property b2350() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2350Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2350Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1713,10 +1713,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2400() As Decimal
+        Public Property b2400() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2400Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2400Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1726,10 +1726,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2410() As Decimal
+        Public Property b2410() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2410Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2410Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1739,10 +1739,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2421() As Decimal
+        Public Property b2421() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2421Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2421Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1752,10 +1752,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2430() As Decimal
+        Public Property b2430() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2430Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2430Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1765,10 +1765,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2450() As Decimal
+        Public Property b2450() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2450Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2450Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1778,10 +1778,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2460() As Decimal
+        Public Property b2460() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2460Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2460Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1791,10 +1791,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2500() As Decimal
+        Public Property b2500() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2500Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2500Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1804,10 +1804,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2510() As Decimal
+        Public Property b2510() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2510Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2510Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1817,10 +1817,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2520() As Decimal
+        Public Property b2520() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2520Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2520Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1830,10 +1830,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2900() As Decimal
+        Public Property b2900() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2900Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2900Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1843,10 +1843,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property b2910() As Decimal
+        Public Property b2910() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.b2910Column),Decimal)
+                    Return CType(Me(Me.tableFinanalizDataNb.b2910Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1856,10 +1856,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property cr90() As String
+        Public Property cr90() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.cr90Column),String)
+                    Return CType(Me(Me.tableFinanalizDataNb.cr90Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1908,10 +1908,10 @@ Partial Public Class FInanalizDataNbDS
             End Set
         End Property
         
-        Public Property lease() As String
+        Public Property lease() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizDataNb.leaseColumn),String)
+                    Return CType(Me(Me.tableFinanalizDataNb.leaseColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -835,83 +835,83 @@ Partial Public Class FinanalizDataDS
         End Sub
         
         Public Overloads Function AddFinanalizDataRow( _
-                    ByVal b110 As String,  _
-                    ByVal b120 As Integer,  _
-                    ByVal b130 As String,  _
-                    ByVal b135 As String,  _
-                    ByVal b140 As String,  _
-                    ByVal b145 As String,  _
-                    ByVal b150 As String,  _
-                    ByVal b190 As String,  _
-                    ByVal b210 As String,  _
-                    ByVal b211 As String,  _
-                    ByVal b212 As String,  _
-                    ByVal b213 As String,  _
-                    ByVal b214 As String,  _
-                    ByVal b215 As String,  _
-                    ByVal b216 As String,  _
-                    ByVal b217 As String,  _
-                    ByVal b220 As String,  _
-                    ByVal b230 As Integer,  _
-                    ByVal b231 As String,  _
-                    ByVal b240 As Integer,  _
-                    ByVal b241 As String,  _
-                    ByVal b250 As String,  _
-                    ByVal b260 As String,  _
-                    ByVal b270 As String,  _
-                    ByVal b290 As String,  _
-                    ByVal b300 As String,  _
-                    ByVal b410 As String,  _
-                    ByVal b411 As String,  _
-                    ByVal b420 As String,  _
-                    ByVal b430 As String,  _
-                    ByVal b431 As String,  _
-                    ByVal b432 As String,  _
-                    ByVal b470 As String,  _
-                    ByVal b490 As String,  _
-                    ByVal b510 As String,  _
-                    ByVal b515 As String,  _
-                    ByVal b520 As String,  _
-                    ByVal b590 As String,  _
-                    ByVal b610 As String,  _
-                    ByVal b620 As String,  _
-                    ByVal b621 As String,  _
-                    ByVal b622 As String,  _
-                    ByVal b623 As String,  _
-                    ByVal b624 As String,  _
-                    ByVal b625 As String,  _
-                    ByVal b630 As String,  _
-                    ByVal b640 As String,  _
-                    ByVal b650 As String,  _
-                    ByVal b660 As String,  _
-                    ByVal b690 As String,  _
-                    ByVal b700 As String,  _
-                    ByVal b940 As String,  _
-                    ByVal b960 As String,  _
-                    ByVal cr90 As String,  _
+                    ByVal b110 As Double,  _
+                    ByVal b120 As Double,  _
+                    ByVal b130 As Double,  _
+                    ByVal b135 As Double,  _
+                    ByVal b140 As Double,  _
+                    ByVal b145 As Double,  _
+                    ByVal b150 As Double,  _
+                    ByVal b190 As Double,  _
+                    ByVal b210 As Double,  _
+                    ByVal b211 As Double,  _
+                    ByVal b212 As Double,  _
+                    ByVal b213 As Double,  _
+                    ByVal b214 As Double,  _
+                    ByVal b215 As Double,  _
+                    ByVal b216 As Double,  _
+                    ByVal b217 As Double,  _
+                    ByVal b220 As Double,  _
+                    ByVal b230 As Double,  _
+                    ByVal b231 As Double,  _
+                    ByVal b240 As Double,  _
+                    ByVal b241 As Double,  _
+                    ByVal b250 As Double,  _
+                    ByVal b260 As Double,  _
+                    ByVal b270 As Double,  _
+                    ByVal b290 As Double,  _
+                    ByVal b300 As Double,  _
+                    ByVal b410 As Double,  _
+                    ByVal b411 As Double,  _
+                    ByVal b420 As Double,  _
+                    ByVal b430 As Double,  _
+                    ByVal b431 As Double,  _
+                    ByVal b432 As Double,  _
+                    ByVal b470 As Double,  _
+                    ByVal b490 As Double,  _
+                    ByVal b510 As Double,  _
+                    ByVal b515 As Double,  _
+                    ByVal b520 As Double,  _
+                    ByVal b590 As Double,  _
+                    ByVal b610 As Double,  _
+                    ByVal b620 As Double,  _
+                    ByVal b621 As Double,  _
+                    ByVal b622 As Double,  _
+                    ByVal b623 As Double,  _
+                    ByVal b624 As Double,  _
+                    ByVal b625 As Double,  _
+                    ByVal b630 As Double,  _
+                    ByVal b640 As Double,  _
+                    ByVal b650 As Double,  _
+                    ByVal b660 As Double,  _
+                    ByVal b690 As Double,  _
+                    ByVal b700 As Double,  _
+                    ByVal b940 As Double,  _
+                    ByVal b960 As Double,  _
+                    ByVal cr90 As Double,  _
                     ByVal data_id As System.Guid,  _
                     ByVal date_pick As Date,  _
                     ByVal finanaliz_id As System.Guid,  _
-                    ByVal lease As String,  _
-                    ByVal r010 As String,  _
-                    ByVal r020 As String,  _
-                    ByVal r029 As String,  _
-                    ByVal r030 As String,  _
-                    ByVal r040 As String,  _
-                    ByVal r050 As String,  _
-                    ByVal r060 As String,  _
-                    ByVal r070 As String,  _
-                    ByVal r080 As String,  _
-                    ByVal r090 As String,  _
-                    ByVal r100 As String,  _
-                    ByVal r120 As String,  _
-                    ByVal r130 As String,  _
-                    ByVal r140 As String,  _
-                    ByVal r141 As String,  _
-                    ByVal r142 As String,  _
-                    ByVal r150 As String,  _
-                    ByVal r190 As String,  _
-                    ByVal r200 As String) As FinanalizDataRow
+                    ByVal lease As Double,  _
+                    ByVal r010 As Double,  _
+                    ByVal r020 As Double,  _
+                    ByVal r029 As Double,  _
+                    ByVal r030 As Double,  _
+                    ByVal r040 As Double,  _
+                    ByVal r050 As Double,  _
+                    ByVal r060 As Double,  _
+                    ByVal r070 As Double,  _
+                    ByVal r080 As Double,  _
+                    ByVal r090 As Double,  _
+                    ByVal r100 As Double,  _
+                    ByVal r120 As Double,  _
+                    ByVal r130 As Double,  _
+                    ByVal r140 As Double,  _
+                    ByVal r141 As Double,  _
+                    ByVal r142 As Double,  _
+                    ByVal r150 As Double,  _
+                    ByVal r190 As Double,  _
+                    ByVal r200 As Double) As FinanalizDataRow
             Dim rowFinanalizDataRow As FinanalizDataRow = CType(Me.NewRow,FinanalizDataRow)
             rowFinanalizDataRow.ItemArray = New Object() {b110, b120, b130, b135, b140, b145, b150, b190, b210, b211, b212, b213, b214, b215, b216, b217, b220, b230, b231, b240, b241, b250, b260, b270, b290, b300, b410, b411, b420, b430, b431, b432, b470, b490, b510, b515, b520, b590, b610, b620, b621, b622, b623, b624, b625, b630, b640, b650, b660, b690, b700, b940, b960, cr90, data_id, date_pick, finanaliz_id, lease, r010, r020, r029, r030, r040, r050, r060, r070, r080, r090, r100, r120, r130, r140, r141, r142, r150, r190, r200}
             Me.Rows.Add(rowFinanalizDataRow)
@@ -1008,113 +1008,113 @@ Partial Public Class FinanalizDataDS
         End Sub
         
         Private Sub InitClass()
-            Me.columnb110 = New System.Data.DataColumn("b110", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb110 = New System.Data.DataColumn("b110", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb110)
-            Me.columnb120 = New System.Data.DataColumn("b120", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.columnb120 = New System.Data.DataColumn("b120", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb120)
-            Me.columnb130 = New System.Data.DataColumn("b130", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb130 = New System.Data.DataColumn("b130", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb130)
-            Me.columnb135 = New System.Data.DataColumn("b135", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb135 = New System.Data.DataColumn("b135", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb135)
-            Me.columnb140 = New System.Data.DataColumn("b140", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb140 = New System.Data.DataColumn("b140", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb140)
-            Me.columnb145 = New System.Data.DataColumn("b145", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb145 = New System.Data.DataColumn("b145", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb145)
-            Me.columnb150 = New System.Data.DataColumn("b150", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb150 = New System.Data.DataColumn("b150", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb150)
-            Me.columnb190 = New System.Data.DataColumn("b190", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb190 = New System.Data.DataColumn("b190", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb190)
-            Me.columnb210 = New System.Data.DataColumn("b210", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb210 = New System.Data.DataColumn("b210", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb210)
-            Me.columnb211 = New System.Data.DataColumn("b211", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb211 = New System.Data.DataColumn("b211", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb211)
-            Me.columnb212 = New System.Data.DataColumn("b212", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb212 = New System.Data.DataColumn("b212", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb212)
-            Me.columnb213 = New System.Data.DataColumn("b213", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb213 = New System.Data.DataColumn("b213", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb213)
-            Me.columnb214 = New System.Data.DataColumn("b214", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb214 = New System.Data.DataColumn("b214", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb214)
-            Me.columnb215 = New System.Data.DataColumn("b215", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb215 = New System.Data.DataColumn("b215", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb215)
-            Me.columnb216 = New System.Data.DataColumn("b216", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb216 = New System.Data.DataColumn("b216", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb216)
-            Me.columnb217 = New System.Data.DataColumn("b217", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb217 = New System.Data.DataColumn("b217", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb217)
-            Me.columnb220 = New System.Data.DataColumn("b220", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb220 = New System.Data.DataColumn("b220", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb220)
-            Me.columnb230 = New System.Data.DataColumn("b230", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.columnb230 = New System.Data.DataColumn("b230", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb230)
-            Me.columnb231 = New System.Data.DataColumn("b231", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb231 = New System.Data.DataColumn("b231", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb231)
-            Me.columnb240 = New System.Data.DataColumn("b240", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.columnb240 = New System.Data.DataColumn("b240", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb240)
-            Me.columnb241 = New System.Data.DataColumn("b241", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb241 = New System.Data.DataColumn("b241", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb241)
-            Me.columnb250 = New System.Data.DataColumn("b250", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb250 = New System.Data.DataColumn("b250", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb250)
-            Me.columnb260 = New System.Data.DataColumn("b260", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb260 = New System.Data.DataColumn("b260", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb260)
-            Me.columnb270 = New System.Data.DataColumn("b270", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb270 = New System.Data.DataColumn("b270", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb270)
-            Me.columnb290 = New System.Data.DataColumn("b290", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb290 = New System.Data.DataColumn("b290", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb290)
-            Me.columnb300 = New System.Data.DataColumn("b300", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb300 = New System.Data.DataColumn("b300", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb300)
-            Me.columnb410 = New System.Data.DataColumn("b410", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb410 = New System.Data.DataColumn("b410", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb410)
-            Me.columnb411 = New System.Data.DataColumn("b411", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb411 = New System.Data.DataColumn("b411", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb411)
-            Me.columnb420 = New System.Data.DataColumn("b420", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb420 = New System.Data.DataColumn("b420", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb420)
-            Me.columnb430 = New System.Data.DataColumn("b430", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb430 = New System.Data.DataColumn("b430", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb430)
-            Me.columnb431 = New System.Data.DataColumn("b431", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb431 = New System.Data.DataColumn("b431", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb431)
-            Me.columnb432 = New System.Data.DataColumn("b432", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb432 = New System.Data.DataColumn("b432", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb432)
-            Me.columnb470 = New System.Data.DataColumn("b470", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb470 = New System.Data.DataColumn("b470", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb470)
-            Me.columnb490 = New System.Data.DataColumn("b490", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb490 = New System.Data.DataColumn("b490", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb490)
-            Me.columnb510 = New System.Data.DataColumn("b510", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb510 = New System.Data.DataColumn("b510", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb510)
-            Me.columnb515 = New System.Data.DataColumn("b515", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb515 = New System.Data.DataColumn("b515", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb515)
-            Me.columnb520 = New System.Data.DataColumn("b520", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb520 = New System.Data.DataColumn("b520", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb520)
-            Me.columnb590 = New System.Data.DataColumn("b590", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb590 = New System.Data.DataColumn("b590", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb590)
-            Me.columnb610 = New System.Data.DataColumn("b610", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb610 = New System.Data.DataColumn("b610", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb610)
-            Me.columnb620 = New System.Data.DataColumn("b620", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb620 = New System.Data.DataColumn("b620", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb620)
-            Me.columnb621 = New System.Data.DataColumn("b621", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb621 = New System.Data.DataColumn("b621", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb621)
-            Me.columnb622 = New System.Data.DataColumn("b622", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb622 = New System.Data.DataColumn("b622", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb622)
-            Me.columnb623 = New System.Data.DataColumn("b623", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb623 = New System.Data.DataColumn("b623", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb623)
-            Me.columnb624 = New System.Data.DataColumn("b624", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb624 = New System.Data.DataColumn("b624", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb624)
-            Me.columnb625 = New System.Data.DataColumn("b625", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb625 = New System.Data.DataColumn("b625", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb625)
-            Me.columnb630 = New System.Data.DataColumn("b630", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb630 = New System.Data.DataColumn("b630", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb630)
-            Me.columnb640 = New System.Data.DataColumn("b640", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb640 = New System.Data.DataColumn("b640", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb640)
-            Me.columnb650 = New System.Data.DataColumn("b650", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb650 = New System.Data.DataColumn("b650", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb650)
-            Me.columnb660 = New System.Data.DataColumn("b660", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb660 = New System.Data.DataColumn("b660", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb660)
-            Me.columnb690 = New System.Data.DataColumn("b690", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb690 = New System.Data.DataColumn("b690", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb690)
-            Me.columnb700 = New System.Data.DataColumn("b700", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb700 = New System.Data.DataColumn("b700", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb700)
-            Me.columnb940 = New System.Data.DataColumn("b940", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb940 = New System.Data.DataColumn("b940", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb940)
-            Me.columnb960 = New System.Data.DataColumn("b960", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnb960 = New System.Data.DataColumn("b960", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnb960)
-            Me.columncr90 = New System.Data.DataColumn("cr90", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columncr90 = New System.Data.DataColumn("cr90", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncr90)
             Me.columndata_id = New System.Data.DataColumn("data_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndata_id)
@@ -1122,45 +1122,45 @@ Partial Public Class FinanalizDataDS
             Me.Columns.Add(Me.columndate_pick)
             Me.columnfinanaliz_id = New System.Data.DataColumn("finanaliz_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnfinanaliz_id)
-            Me.columnlease = New System.Data.DataColumn("lease", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnlease = New System.Data.DataColumn("lease", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnlease)
-            Me.columnr010 = New System.Data.DataColumn("r010", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr010 = New System.Data.DataColumn("r010", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr010)
-            Me.columnr020 = New System.Data.DataColumn("r020", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr020 = New System.Data.DataColumn("r020", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr020)
-            Me.columnr029 = New System.Data.DataColumn("r029", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr029 = New System.Data.DataColumn("r029", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr029)
-            Me.columnr030 = New System.Data.DataColumn("r030", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr030 = New System.Data.DataColumn("r030", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr030)
-            Me.columnr040 = New System.Data.DataColumn("r040", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr040 = New System.Data.DataColumn("r040", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr040)
-            Me.columnr050 = New System.Data.DataColumn("r050", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr050 = New System.Data.DataColumn("r050", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr050)
-            Me.columnr060 = New System.Data.DataColumn("r060", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr060 = New System.Data.DataColumn("r060", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr060)
-            Me.columnr070 = New System.Data.DataColumn("r070", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr070 = New System.Data.DataColumn("r070", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr070)
-            Me.columnr080 = New System.Data.DataColumn("r080", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr080 = New System.Data.DataColumn("r080", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr080)
-            Me.columnr090 = New System.Data.DataColumn("r090", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr090 = New System.Data.DataColumn("r090", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr090)
-            Me.columnr100 = New System.Data.DataColumn("r100", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr100 = New System.Data.DataColumn("r100", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr100)
-            Me.columnr120 = New System.Data.DataColumn("r120", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr120 = New System.Data.DataColumn("r120", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr120)
-            Me.columnr130 = New System.Data.DataColumn("r130", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr130 = New System.Data.DataColumn("r130", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr130)
-            Me.columnr140 = New System.Data.DataColumn("r140", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr140 = New System.Data.DataColumn("r140", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr140)
-            Me.columnr141 = New System.Data.DataColumn("r141", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr141 = New System.Data.DataColumn("r141", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr141)
-            Me.columnr142 = New System.Data.DataColumn("r142", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr142 = New System.Data.DataColumn("r142", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr142)
-            Me.columnr150 = New System.Data.DataColumn("r150", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr150 = New System.Data.DataColumn("r150", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr150)
-            Me.columnr190 = New System.Data.DataColumn("r190", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr190 = New System.Data.DataColumn("r190", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr190)
-            Me.columnr200 = New System.Data.DataColumn("r200", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnr200 = New System.Data.DataColumn("r200", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnr200)
         End Sub
         
@@ -1220,10 +1220,10 @@ Partial Public Class FinanalizDataDS
             Me.tableFinanalizData = CType(Me.Table,FinanalizDataDataTable)
         End Sub
         
-        Public Property b110() As String
+        Public Property b110() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b110Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b110Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1233,10 +1233,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b120() As Integer
+        Public Property b120() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b120Column),Integer)
+                    Return CType(Me(Me.tableFinanalizData.b120Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1246,10 +1246,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b130() As String
+        Public Property b130() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b130Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b130Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1259,10 +1259,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b135() As String
+        Public Property b135() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b135Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b135Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1272,10 +1272,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b140() As String
+        Public Property b140() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b140Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b140Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1285,10 +1285,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b145() As String
+        Public Property b145() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b145Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b145Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1298,10 +1298,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b150() As String
+        Public Property b150() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b150Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b150Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1311,10 +1311,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b190() As String
+        Public Property b190() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b190Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b190Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1324,10 +1324,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b210() As String
+        Public Property b210() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b210Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b210Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1337,10 +1337,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b211() As String
+        Public Property b211() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b211Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b211Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1350,10 +1350,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b212() As String
+        Public Property b212() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b212Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b212Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1363,10 +1363,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b213() As String
+        Public Property b213() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b213Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b213Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1376,10 +1376,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b214() As String
+        Public Property b214() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b214Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b214Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1389,10 +1389,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b215() As String
+        Public Property b215() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b215Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b215Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1402,10 +1402,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b216() As String
+        Public Property b216() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b216Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b216Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1415,10 +1415,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b217() As String
+        Public Property b217() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b217Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b217Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1428,10 +1428,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b220() As String
+        Public Property b220() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b220Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b220Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1441,10 +1441,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b230() As Integer
+        Public Property b230() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b230Column),Integer)
+                    Return CType(Me(Me.tableFinanalizData.b230Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1454,10 +1454,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b231() As String
+        Public Property b231() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b231Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b231Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1467,10 +1467,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b240() As Integer
+        Public Property b240() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b240Column),Integer)
+                    Return CType(Me(Me.tableFinanalizData.b240Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1480,10 +1480,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b241() As String
+        Public Property b241() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b241Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b241Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1493,10 +1493,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b250() As String
+        Public Property b250() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b250Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b250Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1506,10 +1506,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b260() As String
+        Public Property b260() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b260Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b260Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1519,10 +1519,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b270() As String
+        Public Property b270() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b270Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b270Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1532,10 +1532,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b290() As String
+        Public Property b290() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b290Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b290Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1545,10 +1545,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b300() As String
+        Public Property b300() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b300Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b300Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1558,10 +1558,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b410() As String
+        Public Property b410() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b410Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b410Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1571,10 +1571,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b411() As String
+        Public Property b411() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b411Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b411Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1584,10 +1584,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b420() As String
+        Public Property b420() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b420Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b420Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1597,10 +1597,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b430() As String
+        Public Property b430() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b430Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b430Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1610,10 +1610,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b431() As String
+        Public Property b431() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b431Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b431Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1623,10 +1623,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b432() As String
+        Public Property b432() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b432Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b432Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1636,10 +1636,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b470() As String
+        Public Property b470() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b470Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b470Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1649,10 +1649,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b490() As String
+        Public Property b490() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b490Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b490Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1662,10 +1662,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b510() As String
+        Public Property b510() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b510Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b510Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1675,10 +1675,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b515() As String
+        Public Property b515() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b515Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b515Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1688,10 +1688,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b520() As String
+        Public Property b520() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b520Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b520Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1701,10 +1701,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b590() As String
+        Public Property b590() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b590Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b590Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1714,10 +1714,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b610() As String
+        Public Property b610() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b610Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b610Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1727,10 +1727,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b620() As String
+        Public Property b620() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b620Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b620Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1740,10 +1740,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b621() As String
+        Public Property b621() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b621Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b621Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1753,10 +1753,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b622() As String
+        Public Property b622() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b622Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b622Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1766,10 +1766,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b623() As String
+        Public Property b623() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b623Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b623Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1779,10 +1779,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b624() As String
+        Public Property b624() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b624Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b624Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1792,10 +1792,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b625() As String
+        Public Property b625() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b625Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b625Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1805,10 +1805,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b630() As String
+        Public Property b630() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b630Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b630Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1818,10 +1818,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b640() As String
+        Public Property b640() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b640Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b640Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1831,10 +1831,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b650() As String
+        Public Property b650() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b650Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b650Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1844,10 +1844,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b660() As String
+        Public Property b660() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b660Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b660Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1857,10 +1857,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b690() As String
+        Public Property b690() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b690Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b690Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1870,10 +1870,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b700() As String
+        Public Property b700() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b700Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b700Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1883,10 +1883,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b940() As String
+        Public Property b940() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b940Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b940Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1896,10 +1896,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property b960() As String
+        Public Property b960() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.b960Column),String)
+                    Return CType(Me(Me.tableFinanalizData.b960Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1909,10 +1909,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property cr90() As String
+        Public Property cr90() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.cr90Column),String)
+                    Return CType(Me(Me.tableFinanalizData.cr90Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1961,10 +1961,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property lease() As String
+        Public Property lease() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.leaseColumn),String)
+                    Return CType(Me(Me.tableFinanalizData.leaseColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1974,10 +1974,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r010() As String
+        Public Property r010() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r010Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r010Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1987,10 +1987,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r020() As String
+        Public Property r020() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r020Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r020Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2000,10 +2000,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r029() As String
+        Public Property r029() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r029Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r029Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2013,10 +2013,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r030() As String
+        Public Property r030() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r030Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r030Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2026,10 +2026,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r040() As String
+        Public Property r040() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r040Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r040Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2039,10 +2039,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r050() As String
+        Public Property r050() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r050Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r050Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2052,10 +2052,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r060() As String
+        Public Property r060() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r060Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r060Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2065,10 +2065,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r070() As String
+        Public Property r070() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r070Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r070Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2078,10 +2078,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r080() As String
+        Public Property r080() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r080Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r080Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2091,10 +2091,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r090() As String
+        Public Property r090() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r090Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r090Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2104,10 +2104,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r100() As String
+        Public Property r100() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r100Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r100Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2117,10 +2117,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r120() As String
+        Public Property r120() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r120Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r120Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2130,10 +2130,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r130() As String
+        Public Property r130() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r130Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r130Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2143,10 +2143,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r140() As String
+        Public Property r140() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r140Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r140Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2156,10 +2156,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r141() As String
+        Public Property r141() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r141Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r141Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2169,10 +2169,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r142() As String
+        Public Property r142() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r142Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r142Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2182,10 +2182,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r150() As String
+        Public Property r150() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r150Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r150Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2195,10 +2195,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r190() As String
+        Public Property r190() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r190Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r190Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2208,10 +2208,10 @@ Partial Public Class FinanalizDataDS
             End Set
         End Property
         
-        Public Property r200() As String
+        Public Property r200() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableFinanalizData.r200Column),String)
+                    Return CType(Me(Me.tableFinanalizData.r200Column),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -170,6 +170,7 @@ Partial Public Class MailOtherDS
         Private column_mail_no As System.Data.DataColumn
         
         Private columnauthor As System.Data.DataColumn
+        Private columnhas_pinned_file As System.Data.DataColumn
         
         Private columncontact_name As System.Data.DataColumn
         
@@ -239,6 +240,11 @@ Partial Public Class MailOtherDS
         Public ReadOnly Property authorColumn() As System.Data.DataColumn
             Get
                 Return Me.columnauthor
+            End Get
+        End Property
+        Public ReadOnly Property has_pinned_fileColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnhas_pinned_file
             End Get
         End Property
         
@@ -338,6 +344,7 @@ Partial Public Class MailOtherDS
             Me.columnmail_id = Me.Columns("mail_id")
             Me.column_mail_no = Me.Columns("_mail_no")
             Me.columnauthor = Me.Columns("author")
+            Me.columnhas_pinned_file = Me.Columns("has_pinned_file")
             Me.columncontact_name = Me.Columns("contact_name")
             Me.columndocument_name = Me.Columns("document_name")
             Me.columndocument_type = Me.Columns("document_type")
@@ -355,7 +362,9 @@ Partial Public Class MailOtherDS
             Me.column_mail_no = New System.Data.DataColumn("_mail_no", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.column_mail_no)
             Me.columnauthor = New System.Data.DataColumn("author", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.columnhas_pinned_file = New System.Data.DataColumn("has_pinned_file", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnauthor)
+            Me.Columns.Add(Me.columnhas_pinned_file)
             Me.columncontact_name = New System.Data.DataColumn("contact_name", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncontact_name)
             Me.columndocument_name = New System.Data.DataColumn("document_name", GetType(String), Nothing, System.Data.MappingType.Element)
@@ -467,6 +476,18 @@ Partial Public Class MailOtherDS
             End Get
             Set
                 Me(Me.tableMailOther.authorColumn) = value
+            End Set
+        End Property
+        Public Property has_pinned_file() As Boolean
+            Get
+                Try 
+                    Return CType(Me(Me.tableMailOther.has_pinned_fileColumn),Boolean)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableMailOther.has_pinned_fileColumn) = value
             End Set
         End Property
         
@@ -598,9 +619,15 @@ Partial Public Class MailOtherDS
         Public Function IsauthorNull() As Boolean
             Return Me.IsNull(Me.tableMailOther.authorColumn)
         End Function
+        Public Function Ishas_pinned_fileNull() As Boolean
+            Return Me.IsNull(Me.tableMailOther.has_pinned_fileColumn)
+        End Function
         
         Public Sub SetauthorNull()
             Me(Me.tableMailOther.authorColumn) = System.Convert.DBNull
+        End Sub
+        Public Sub Sethas_pinned_fileNull()
+            Me(Me.tableMailOther.has_pinned_fileColumn) = System.Convert.DBNull
         End Sub
         
         Public Function Iscontact_nameNull() As Boolean

@@ -232,6 +232,7 @@ Partial Public Class MailOutDS
         Private columnreceipt_date As System.Data.DataColumn
         
         Private columnreply_id As System.Data.DataColumn
+        Private columnparent_id As System.Data.DataColumn
         
         Private columnreport_string As System.Data.DataColumn
         
@@ -505,6 +506,11 @@ Partial Public Class MailOutDS
                 Return Me.columnreply_id
             End Get
         End Property
+        Public ReadOnly Property parent_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnparent_id
+            End Get
+        End Property
         
         Public ReadOnly Property report_stringColumn() As System.Data.DataColumn
             Get
@@ -676,7 +682,7 @@ Partial Public Class MailOutDS
                     ByVal sender_address As String,  _
                     ByVal transaction_id As System.Guid,  _
                     ByVal type_envelope As String,  _
-                    ByVal type_request As Integer,  _
+                    ByVal type_request As String,  _
                     ByVal weight As Integer) As MailOutRow
             Dim rowMailOutRow As MailOutRow = CType(Me.NewRow,MailOutRow)
             rowMailOutRow.ItemArray = New Object() {mail_id, _mail_no, _reply, _status, author, comment, contact_id, declared_amount, declared_value, deleted, document_name, evrono, has_pinned_file, include_report, include_report_applications, include_report_other_data, inventory_sender, inventory_table, is_list, is_return, items_count, mail_description_summ, mail_number, mail_registry_id, mail_weight, manproc_id, measure_report_type, notes, original_document_id, personList_json, post_id, post_track_number, receipt_date, reply_id, report_string, response_waiting_date, rpss_api_sended, rpss_created, rpss_id, rpss_last_update, rpss_status, russian_post_comment, russian_post_id, russian_post_shipment_amount, send_date, sender, sender_address, transaction_id, type_envelope, type_request, weight}
@@ -732,6 +738,7 @@ Partial Public Class MailOutDS
             Me.columnpost_track_number = Me.Columns("post_track_number")
             Me.columnreceipt_date = Me.Columns("receipt_date")
             Me.columnreply_id = Me.Columns("reply_id")
+            Me.columnparent_id = Me.Columns("parent_id")
             Me.columnreport_string = Me.Columns("report_string")
             Me.columnresponse_waiting_date = Me.Columns("response_waiting_date")
             Me.columnrpss_api_sended = Me.Columns("rpss_api_sended")
@@ -819,7 +826,9 @@ Partial Public Class MailOutDS
             Me.columnreceipt_date = New System.Data.DataColumn("receipt_date", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnreceipt_date)
             Me.columnreply_id = New System.Data.DataColumn("reply_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.columnparent_id = New System.Data.DataColumn("parent_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnreply_id)
+            Me.Columns.Add(Me.columnparent_id)
             Me.columnreport_string = New System.Data.DataColumn("report_string", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnreport_string)
             Me.columnresponse_waiting_date = New System.Data.DataColumn("response_waiting_date", GetType(Date), Nothing, System.Data.MappingType.Element)
@@ -850,7 +859,7 @@ Partial Public Class MailOutDS
             Me.Columns.Add(Me.columntransaction_id)
             Me.columntype_envelope = New System.Data.DataColumn("type_envelope", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntype_envelope)
-            Me.columntype_request = New System.Data.DataColumn("type_request", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.columntype_request = New System.Data.DataColumn("type_request", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntype_request)
             Me.columnweight = New System.Data.DataColumn("weight", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnweight)
@@ -1352,6 +1361,18 @@ Partial Public Class MailOutDS
                 Me(Me.tableMailOut.reply_idColumn) = value
             End Set
         End Property
+        Public Property parent_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableMailOut.parent_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableMailOut.parent_idColumn) = value
+            End Set
+        End Property
         
         Public Property report_string() As String
             Get
@@ -1548,10 +1569,10 @@ Partial Public Class MailOutDS
             End Set
         End Property
         
-        Public Property type_request() As Integer
+        Public Property type_request() As String
             Get
                 Try 
-                    Return CType(Me(Me.tableMailOut.type_requestColumn),Integer)
+                    Return CType(Me(Me.tableMailOut.type_requestColumn),String)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1833,9 +1854,15 @@ Partial Public Class MailOutDS
         Public Function Isreply_idNull() As Boolean
             Return Me.IsNull(Me.tableMailOut.reply_idColumn)
         End Function
+        Public Function Isparent_idNull() As Boolean
+            Return Me.IsNull(Me.tableMailOut.parent_idColumn)
+        End Function
         
         Public Sub Setreply_idNull()
             Me(Me.tableMailOut.reply_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Sub Setparent_idNull()
+            Me(Me.tableMailOut.parent_idColumn) = System.Convert.DBNull
         End Sub
         
         Public Function Isreport_stringNull() As Boolean

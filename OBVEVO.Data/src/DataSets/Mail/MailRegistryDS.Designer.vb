@@ -172,6 +172,7 @@ Partial Public Class MailRegistryDS
         Private columnmail_type As System.Data.DataColumn
         
         Private columnmanproc_id As System.Data.DataColumn
+        Private columnauthor As System.Data.DataColumn
         
         Private columnno_return As System.Data.DataColumn
         
@@ -259,6 +260,11 @@ Partial Public Class MailRegistryDS
         Public ReadOnly Property manproc_idColumn() As System.Data.DataColumn
             Get
                 Return Me.columnmanproc_id
+            End Get
+        End Property
+        Public ReadOnly Property authorColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnauthor
             End Get
         End Property
         
@@ -381,7 +387,7 @@ Partial Public Class MailRegistryDS
                     ByVal postoffice_code As String,  _
                     ByVal registry_id As System.Guid,  _
                     ByVal registry_name As String,  _
-                    ByVal registry_number As Integer,  _
+                    ByVal registry_number As String,  _
                     ByVal russian_post_batch_amount As Decimal,  _
                     ByVal russian_post_batch_name As String,  _
                     ByVal russian_post_id As String,  _
@@ -410,6 +416,7 @@ Partial Public Class MailRegistryDS
             Me.columnmail_count = Me.Columns("mail_count")
             Me.columnmail_type = Me.Columns("mail_type")
             Me.columnmanproc_id = Me.Columns("manproc_id")
+            Me.columnauthor = Me.Columns("author")
             Me.columnno_return = Me.Columns("no_return")
             Me.columnnotes = Me.Columns("notes")
             Me.columnpostoffice_address = Me.Columns("postoffice_address")
@@ -435,7 +442,9 @@ Partial Public Class MailRegistryDS
             Me.columnmail_type = New System.Data.DataColumn("mail_type", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnmail_type)
             Me.columnmanproc_id = New System.Data.DataColumn("manproc_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.columnauthor = New System.Data.DataColumn("author", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnmanproc_id)
+            Me.Columns.Add(Me.columnauthor)
             Me.columnno_return = New System.Data.DataColumn("no_return", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnno_return)
             Me.columnnotes = New System.Data.DataColumn("notes", GetType(String), Nothing, System.Data.MappingType.Element)
@@ -448,7 +457,7 @@ Partial Public Class MailRegistryDS
             Me.Columns.Add(Me.columnregistry_id)
             Me.columnregistry_name = New System.Data.DataColumn("registry_name", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnregistry_name)
-            Me.columnregistry_number = New System.Data.DataColumn("registry_number", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.columnregistry_number = New System.Data.DataColumn("registry_number", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnregistry_number)
             Me.columnrussian_post_batch_amount = New System.Data.DataColumn("russian_post_batch_amount", GetType(Decimal), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrussian_post_batch_amount)
@@ -575,6 +584,18 @@ Partial Public Class MailRegistryDS
                 Me(Me.tableMailRegistry.manproc_idColumn) = value
             End Set
         End Property
+        Public Property author() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableMailRegistry.authorColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableMailRegistry.authorColumn) = value
+            End Set
+        End Property
         
         Public Property no_return() As Integer
             Get
@@ -654,10 +675,10 @@ Partial Public Class MailRegistryDS
             End Set
         End Property
         
-        Public Property registry_number() As Integer
+        Public Property registry_number() As String
             Get
                 Try 
-                    Return CType(Me(Me.tableMailRegistry.registry_numberColumn),Integer)
+                    Return CType(Me(Me.tableMailRegistry.registry_numberColumn),String)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -798,9 +819,15 @@ Partial Public Class MailRegistryDS
         Public Function Ismanproc_idNull() As Boolean
             Return Me.IsNull(Me.tableMailRegistry.manproc_idColumn)
         End Function
+        Public Function IsauthorNull() As Boolean
+            Return Me.IsNull(Me.tableMailRegistry.authorColumn)
+        End Function
         
         Public Sub Setmanproc_idNull()
             Me(Me.tableMailRegistry.manproc_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Sub SetauthorNull()
+            Me(Me.tableMailRegistry.authorColumn) = System.Convert.DBNull
         End Sub
         
         Public Function Isno_returnNull() As Boolean

@@ -1,0 +1,150 @@
+Namespace BO
+
+    ''' <summary>The parameters of the document templates (DocumentParams rows).</summary>
+    Partial Public NotInheritable Class ParamBO
+
+        Public Shared Function GetAll() As ParamsDS
+            Dim result As New ParamsDS()
+            Dim adapter As New UpperTableAdapter("DocumentParams", "SELECT P.* FROM DocumentParams AS P", "document_id", "param_id", "parent_id")
+            adapter.Fill(result.Params, Nothing)
+            Return result
+        End Function
+
+    End Class
+
+    ''' <summary>The documents of the groups of templates (DocumentGroupValues rows).</summary>
+    Partial Public NotInheritable Class DocumentGroupValuesBO
+
+        Public Shared Function GetAll() As DocumentGroupValuesDS
+            Dim result As New DocumentGroupValuesDS()
+            Dim adapter As New UpperTableAdapter("DocumentGroupValues", "SELECT DGV.* FROM DocumentGroupValues AS DGV", "document_id", "documentgroup_id")
+            adapter.Fill(result.DocumentGroupValues, Nothing)
+            Return result
+        End Function
+
+    End Class
+
+    ''' <summary>The documents of the actions of the procedure types (ActionDocument rows).</summary>
+    Partial Public NotInheritable Class ActionDocumentBO
+
+        Private Shared Function Adapter(Optional ByVal transaction As IDbTransaction = Nothing) As UpperTableAdapter
+            Return New UpperTableAdapter("ActionDocument", "SELECT AD.* FROM ActionDocument AS AD", "procedure_id", "action_id", "document_id") With {.Transaction = transaction}
+        End Function
+
+        Public Shared Function GetAll() As ActionDocumentDS
+            Dim result As New ActionDocumentDS()
+            Adapter().Fill(result.ActionDocument, Nothing)
+            Return result
+        End Function
+
+        ''' <summary>The actions a document belongs to.</summary>
+        Public Shared Function GetByDocumentId(ByVal documentId As Guid, Optional ByVal transaction As IDbTransaction = Nothing) As ActionDocumentDS
+            Dim result As New ActionDocumentDS()
+            Adapter(transaction).Fill(result.ActionDocument, "AD.document_id = @p0", documentId)
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' Adds the document to the action of the procedure type; message tells what happened (the
+        ''' document was added, or the action already had it, which adds nothing).
+        ''' </summary>
+        Public Shared Sub AddDocumentToAction(ByVal procedureId As Guid, ByVal actionId As Guid, ByVal documentId As Guid, ByRef message As String)
+            Dim result As New ActionDocumentDS()
+            Dim adapter As UpperTableAdapter = BO.ActionDocumentBO.Adapter()
+            adapter.Fill(result.ActionDocument, "AD.procedure_id = @p0 AND AD.action_id = @p1 AND AD.document_id = @p2", procedureId, actionId, documentId)
+            If result.ActionDocument.Count > 0 Then
+                message = "Документ уже включён в мероприятие"
+                Return
+            End If
+            adapter.Run("INSERT INTO ActionDocument (procedure_id, action_id, document_id) VALUES (@p0, @p1, @p2)", procedureId, actionId, documentId)
+            message = "Документ включён в мероприятие"
+        End Sub
+
+    End Class
+
+    ''' <summary>The groups of estate items (ItemGroup rows).</summary>
+    Partial Public NotInheritable Class ItemGroupBO
+
+        ''' <summary>A new group row of the data set (not yet added) with a new id, made by the user.</summary>
+        Public Shared Function NewItemGroupRow(ByVal ds As ItemGroupDS) As ItemGroupDS.ItemGroupRow
+            Dim row As ItemGroupDS.ItemGroupRow = ds.ItemGroup.NewItemGroupRow()
+            row.group_id = Guid.NewGuid()
+            row.iscustom = True
+            Return row
+        End Function
+
+    End Class
+
+    ''' <summary>The objects under construction of builder debtors (Building rows).</summary>
+    Partial Public NotInheritable Class BuildingBO
+
+        Private Shared Function Adapter() As UpperTableAdapter
+            Return New UpperTableAdapter("Building", "SELECT B.* FROM Building AS B", "building_id")
+        End Function
+
+        Public Shared Function GetAll() As BuildingDS
+            Dim result As New BuildingDS()
+            Adapter().Fill(result.Building, "ORDER BY B.name")
+            Return result
+        End Function
+
+        Public Shared Sub Update(ByVal ds As BuildingDS)
+            Adapter().Update(ds.Building)
+        End Sub
+
+    End Class
+
+    ''' <summary>The representatives at the meetings (AssemblyRepresentative rows).</summary>
+    Partial Public NotInheritable Class AssemblyRepresentativeBO
+
+        Public Shared Sub Delete(ByVal reprId As Guid)
+            Dim adapter As New UpperTableAdapter("AssemblyRepresentative", "SELECT AR.* FROM AssemblyRepresentative AS AR", "repr_id")
+            adapter.Run("DELETE FROM AssemblyRepresentative WHERE repr_id = @p0", reprId)
+        End Sub
+
+    End Class
+
+    ''' <summary>The managers (Manager rows).</summary>
+    Partial Public NotInheritable Class ManagerBO
+
+        Public Shared Function GetAll(ByVal transaction As IDbTransaction) As ManagerDS
+            Dim result As New ManagerDS()
+            Dim adapter As New UpperTableAdapter("Manager", "SELECT M.* FROM Manager AS M", "manager_id") With {.Transaction = transaction}
+            adapter.Fill(result.Manager, "ORDER BY M.lastname, M.firstname")
+            Return result
+        End Function
+
+    End Class
+
+    ''' <summary>The users of the program (UserList rows).</summary>
+    Partial Public NotInheritable Class UserBO
+
+        Public Shared Function GetAll(ByVal connection As IDbConnection) As UserDS
+            Dim result As New UserDS()
+            Dim adapter As New UpperTableAdapter("UserList", "SELECT U.* FROM UserList AS U", "user_id") With {.Connection = connection}
+            adapter.Fill(result.User, "ORDER BY U.login")
+            Return result
+        End Function
+
+    End Class
+
+End Namespace
+
+''' <summary>The court acts of the procedures (CourtDocuments rows); callers name it OBVEVO.Data.CourtDocumentsBO.</summary>
+Partial Public NotInheritable Class CourtDocumentsBO
+
+    Private Shared Function Adapter() As UpperTableAdapter
+        Return New UpperTableAdapter("CourtDocuments", "SELECT CD.* FROM CourtDocuments AS CD", "id")
+    End Function
+
+    Public Shared Function GetAll() As CourtDocumentsDS
+        Dim result As New CourtDocumentsDS()
+        Adapter().Fill(result.CourtDocuments, Nothing)
+        Return result
+    End Function
+
+    Public Shared Sub DeleteById(ByVal id As Guid)
+        Adapter().Run("DELETE FROM CourtDocuments WHERE id = @p0", id)
+    End Sub
+
+End Class
