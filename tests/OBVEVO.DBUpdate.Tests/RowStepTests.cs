@@ -1,0 +1,136 @@
+using System;
+using System.Linq;
+using OBVEVO.DBUpdate.ContactUpdate;
+using OBVEVO.DBUpdate.CourtDocumentsUpdate;
+using OBVEVO.DBUpdate.DebtorDebt;
+using OBVEVO.DBUpdate.ItemList;
+using OBVEVO.DBUpdate.ManagerProcedureUpdate;
+using Xunit;
+
+/// <summary>The steps that fill new columns of existing rows, each on the tables it reads.</summary>
+public class RowStepTests
+{
+    const string Procedures =
+        "CREATE TABLE Deptor (deptor_id uuid PRIMARY KEY, name text, id_region int, region1 text);" +
+        "CREATE TABLE ProcedureList (procedure_id uuid PRIMARY KEY, shortname text);" +
+        "CREATE TABLE ManagerProcedure (manproc_id uuid PRIMARY KEY, deptor_id uuid, procedure_id uuid, assigned_manager_date timestamp, open_proc_court_doc_id uuid);";
+
+    static Guid AddProcedure(TestDatabase db, string debtor, int? regionId, string region)
+    {
+        Guid deptor = Guid.NewGuid(), procedure = Guid.NewGuid();
+        db.Execute("INSERT INTO Deptor VALUES (@p0, @p1, @p2, @p3)", deptor, debtor, regionId, region);
+        db.Execute("INSERT INTO ManagerProcedure (manproc_id, deptor_id, procedure_id) VALUES (@p0, @p1, '00000002-0000-0000-0000-000000000000')", procedure, deptor);
+        return procedure;
+    }
+
+    [Fact]
+    public void ItemsWithoutLocationTakeTheDebtorsRegionAndTheDebtorIsNamed()
+    {
+        using (var db = new TestDatabase(Procedures + "CREATE TABLE ItemList (item_id uuid PRIMARY KEY, manproc_id uuid, region_code smallint)"))
+        {
+            Guid coded = AddProcedure(db, "ООО Ромашка", 66, null), named = AddProcedure(db, "ООО Лютик", null, "Московская обл."),
+                unknown = AddProcedure(db, "ООО Василёк", null, "Нигде");
+            db.Execute("INSERT INTO ItemList VALUES (gen_random_uuid(), @p0, NULL), (gen_random_uuid(), @p1, NULL), (gen_random_uuid(), @p2, NULL), (gen_random_uuid(), @p1, 77)", coded, named, unknown);
+
+            string debtors = new ItemListTo32300(db.Connection, null).Update();
+
+            Assert.Equal("ООО Лютик, ООО Ромашка", debtors);
+            Assert.Equal((short)66, db.Scalar("SELECT region_code FROM ItemList WHERE manproc_id = @p0", coded));
+            Assert.Equal(1L, db.Scalar("SELECT count(*) FROM ItemList WHERE manproc_id = @p0 AND region_code = 50", named));
+            Assert.Equal(1L, db.Scalar("SELECT count(*) FROM ItemList WHERE manproc_id = @p0 AND region_code = 77", named));
+            Assert.Null(db.Scalar("SELECT region_code FROM ItemList WHERE manproc_id = @p0", unknown));
+            Assert.Equal("", new ItemListTo32300(db.Connection, null).Update());
+        }
+    }
+
+    [Fact]
+    public void ReceivablesWithoutRegionTakeTheDebtorsRegion()
+    {
+        using (var db = new TestDatabase(Procedures + "CREATE TABLE DeptorsDebt (ID uuid PRIMARY KEY, manproc_id uuid, region_code smallint)"))
+        {
+            Guid procedure = AddProcedure(db, "ИП Петров", null, "Республика Татарстан");
+            db.Execute("INSERT INTO DeptorsDebt VALUES (gen_random_uuid(), @p0, NULL)", procedure);
+
+            new DeptorsDebtTo32300(db.Connection, null).Update();
+
+            Assert.Equal((short)16, db.Scalar("SELECT region_code FROM DeptorsDebt"));
+        }
+    }
+
+    [Fact]
+    public void ContactRegionCodesComeFromTheirRegionNames()
+    {
+        using (var db = new TestDatabase("CREATE TABLE Contact (contact_id uuid PRIMARY KEY, region1 text, region2 text, id_region int, id_region_postal int)"))
+        {
+            Guid moscow = Guid.NewGuid(), kept = Guid.NewGuid();
+            db.Execute("INSERT INTO Contact VALUES (@p0, 'г. Москва', 'Ханты-Мансийский автономный округ - Югра', NULL, NULL), (@p1, 'Тверская область', 'Марс', 5, NULL)", moscow, kept);
+
+            new ContactRegionsUpdateTo32600().Update(db.Connection, null);
+
+            Assert.Equal(77, db.Scalar("SELECT id_region FROM Contact WHERE contact_id = @p0", moscow));
+            Assert.Equal(86, db.Scalar("SELECT id_region_postal FROM Contact WHERE contact_id = @p0", moscow));
+            Assert.Equal(5, db.Scalar("SELECT id_region FROM Contact WHERE contact_id = @p0", kept));
+            Assert.Null(db.Scalar("SELECT id_region_postal FROM Contact WHERE contact_id = @p0", kept));
+        }
+    }
+
+    [Fact]
+    public void ExactSumMovesToTheRecoveredSumAndConflictingSumsNameTheirProcedure()
+    {
+        using (var db = new TestDatabase(Procedures +
+            "CREATE TABLE DeptorsDebt (ID uuid PRIMARY KEY, manproc_id uuid, ExactSumm numeric, sum_exacted numeric)"))
+        {
+            db.Execute("INSERT INTO ProcedureList VALUES ('00000002-0000-0000-0000-000000000000', 'КП')");
+            Guid moved = AddProcedure(db, "ООО Ромашка", null, null), conflict = AddProcedure(db, "ООО Лютик", null, null);
+            db.Execute("INSERT INTO DeptorsDebt VALUES (gen_random_uuid(), @p0, 1500, 0), (gen_random_uuid(), @p1, 700, 500), (gen_random_uuid(), @p1, 300, 300)", moved, conflict);
+
+            new DebtorDebtTo3260().Update(db.Connection, null);
+            var names = new DebtorsDebtExactWarningTo32601().GetWarningManagerProcedureNames(db.Connection, null).ToList();
+
+            Assert.Equal(1500m, db.Scalar("SELECT sum_exacted FROM DeptorsDebt WHERE manproc_id = @p0", moved));
+            Assert.Equal(new[] { "ООО Лютик (КП)" }, names);
+        }
+    }
+
+    [Fact]
+    public void ProcedureGetsTheCourtActOfTheManagersAssignmentDay()
+    {
+        using (var db = new TestDatabase(Procedures +
+            "CREATE TABLE CourtDocuments (id uuid PRIMARY KEY, manproc_id uuid, publish_date timestamp, file_path text, in_file_storage boolean)"))
+        {
+            Guid procedure = AddProcedure(db, "ООО Ромашка", null, null), other = AddProcedure(db, "ООО Лютик", null, null);
+            db.Execute("UPDATE ManagerProcedure SET assigned_manager_date = '2019-03-04 00:00'");
+            Guid act = Guid.NewGuid();
+            db.Execute("INSERT INTO CourtDocuments VALUES (gen_random_uuid(), @p0, '2019-02-01 10:00', 'Определения суда\\a.pdf', NULL), " +
+                       "(@p1, @p0, '2019-03-04 15:30', '/home/user/b.pdf', NULL), (gen_random_uuid(), @p0, '2019-03-05 09:00', NULL, NULL)", procedure, act);
+
+            new ManagerProcedureTo32900(db.Connection, null).Update();
+            new CourtDocumentsUpdateTo32900().UpdateTo32900(db.Connection, null);
+
+            Assert.Equal(act, db.Scalar("SELECT open_proc_court_doc_id FROM ManagerProcedure WHERE manproc_id = @p0", procedure));
+            Assert.Null(db.Scalar("SELECT open_proc_court_doc_id FROM ManagerProcedure WHERE manproc_id = @p0", other));
+            Assert.Equal("Определения суда\\a.pdf:True|/home/user/b.pdf:False|:False",
+                string.Join("|", db.Scalar("SELECT string_agg(coalesce(file_path, '') || ':' || CASE WHEN in_file_storage THEN 'True' ELSE 'False' END, '|' ORDER BY publish_date) FROM CourtDocuments")));
+        }
+    }
+
+    [Fact]
+    public void NewFlagsAreSetForRowsEnteredBeforeThem()
+    {
+        using (var db = new TestDatabase(
+            "CREATE TABLE DeptorsDebt (ID uuid PRIMARY KEY, in_report boolean);" +
+            "CREATE TABLE ItemList (item_id uuid PRIMARY KEY, is_personal boolean, item_sold boolean, is_sale_paid boolean)"))
+        {
+            db.Execute("INSERT INTO DeptorsDebt VALUES (gen_random_uuid(), NULL), (gen_random_uuid(), FALSE)");
+            db.Execute("INSERT INTO ItemList VALUES (gen_random_uuid(), TRUE, TRUE, NULL), (gen_random_uuid(), TRUE, FALSE, NULL), (gen_random_uuid(), FALSE, TRUE, NULL)");
+
+            new DeptorsDebt3240To3250().Update(db.Connection, null);
+            new PersonalPropertyUpdateSale2702To3280(db.Connection, null).Update();
+
+            Assert.Equal(1L, db.Scalar("SELECT count(*) FROM DeptorsDebt WHERE in_report"));
+            Assert.Equal(1L, db.Scalar("SELECT count(*) FROM DeptorsDebt WHERE NOT in_report"));
+            Assert.Equal(1L, db.Scalar("SELECT count(*) FROM ItemList WHERE is_sale_paid"));
+            Assert.Equal(1L, db.Scalar("SELECT count(*) FROM ItemList WHERE is_sale_paid AND is_personal AND item_sold"));
+        }
+    }
+}
