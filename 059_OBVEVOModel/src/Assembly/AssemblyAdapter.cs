@@ -69,7 +69,7 @@ namespace OBVEVO.Model.Assembly
             }
         }
 
-        public AssemblyAdapter(Guid manProcId, DateTime dateAssembly, AssemblyType assemblyType = AssemblyType.Основное) : this()
+        public AssemblyAdapter(Guid manProcId, DateTime dateAssembly, AssemblyType assemblyType = AssemblyType.Creditors) : this()
         {
             // The procedure id is written into the blank row. If no current meeting is found, the
             // adapter keeps that unsaved row, which can later be created in the database.
@@ -143,7 +143,7 @@ namespace OBVEVO.Model.Assembly
                 AssemblyDate = _meeting.MeetingDate;
                 // Worker meetings keep their document-review dates untouched; only the other
                 // meeting types copy the review window from the json.
-                if (Type != AssemblyType.Работники)
+                if (Type != AssemblyType.Workers)
                 {
                     AssemblyDocBegin = _meeting.BeginAcquaintance;
                     AssemblyDocEnd = _meeting.EndAcquaintance;
@@ -2414,10 +2414,10 @@ namespace OBVEVO.Model.Assembly
             return listAssemblyParticipants;
         }
     
-        private DBCommon.BulletinTypes _setBulletinType(string type)
+        private OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes _setBulletinType(string type)
         {
             // Unknown or null ballot names fall back to the simple ballot.
-            DBCommon.BulletinTypes typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1;
+            OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes typeResult = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1;
             switch (type)
             {
                 case "бюллетень1Простой":
@@ -2590,8 +2590,8 @@ namespace OBVEVO.Model.Assembly
             var assemblyDS = BO.AssemblyBO.GetByID(manProcId, type);
             switch (type)
             {
-                case AssemblyType.Основное:
-                case AssemblyType.Повторное:
+                case AssemblyType.Creditors:
+                case AssemblyType.BuilderCreditors:
                     // The procedure changes only when it currently points at the removed meeting.
                     // Links to other meetings are left alone.
                     if (manProcRow.assembly_id.Equals(assemblyId))
@@ -2611,7 +2611,7 @@ namespace OBVEVO.Model.Assembly
                         BO.ManagerProcedureBO.Update(manProcDS);
                     }
                     break;
-                case AssemblyType.Комитет:
+                case AssemblyType.Committee:
                     if (manProcRow.comm_assembly_id.Equals(assemblyId))
                     {
                         if (assemblyDS.Assembly.Count > 0)
@@ -2625,7 +2625,7 @@ namespace OBVEVO.Model.Assembly
                         BO.ManagerProcedureBO.Update(manProcDS);
                     }
                     break;
-                case AssemblyType.Работники:
+                case AssemblyType.Workers:
                     if (manProcRow.worker_assembly_id.Equals(assemblyId))
                     {
                         if (assemblyDS.Assembly.Count > 0)
@@ -2639,7 +2639,7 @@ namespace OBVEVO.Model.Assembly
                         BO.ManagerProcedureBO.Update(manProcDS);
                     }
                     break;
-                case AssemblyType.Застройщик:
+                case AssemblyType.Builders:
                     if (manProcRow.builder_assembly_id.Equals(assemblyId))
                     {
                         if (assemblyDS.Assembly.Count > 0)

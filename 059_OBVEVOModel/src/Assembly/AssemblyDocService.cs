@@ -29,11 +29,11 @@ namespace OBVEVO.Model.Assembly
             // debtor uses the first completed normal creditors' meeting.
             if (DeptorBO.IsBuilder(deptor.Deptor[0]))
             {
-                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.Owners);
+                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.BuilderCreditors);
             }
             else
             {
-                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.Normal);
+                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.Creditors);
             }
 
             Guid assemblyId = Guid.Empty;
@@ -55,7 +55,7 @@ namespace OBVEVO.Model.Assembly
                 AssemblyBO.AgendaItem[] questions = assemblyAdapter.GetAgendaItems();
                 // Committee and postal meetings always report 0 here. The registration count does
                 // not apply to them.
-                if (assemblyAdapter.Type != AssemblyType.General && assemblyAdapter.Type != AssemblyType.Absentee)
+                if (assemblyAdapter.Type != AssemblyType.Committee && assemblyAdapter.Type != AssemblyType.Builders)
                 {
                     // Only the first agenda item decides whether secured creditors vote. When it
                     // does, the count uses the representatives able to vote; otherwise it counts
@@ -140,7 +140,7 @@ namespace OBVEVO.Model.Assembly
                         }
                         // The newspaper notice is shown only for postal votes in procedures that
                         // are not for individuals, and only when its date is set.
-                        if(assemblyType == AssemblyType.Absentee)
+                        if(assemblyType == AssemblyType.Builders)
                         {
                             if (!DBCommon.ProcedureForPhysical(manDS.ManagerProcedure[0].procedure_id))
                             {
@@ -211,7 +211,7 @@ namespace OBVEVO.Model.Assembly
                                     stringBuilder.Append("<td align=\"left\" valign=\"top\" rowspan=\"");
                                     stringBuilder.Append(assemblyAdapter.ОсновныеВопросы.Count);
                                     stringBuilder.Append("\">");
-                                    if (assemblyType == AssemblyType.General)
+                                    if (assemblyType == AssemblyType.Committee)
                                     {
                                         stringBuilder.Append("Заседание не состоялось по причине отсутствия кворума");
                                     }
@@ -312,11 +312,11 @@ namespace OBVEVO.Model.Assembly
 
             if (DeptorBO.IsBuilder(deptor.Deptor[0]))
             {
-                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.Owners);
+                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.BuilderCreditors);
             }
             else
             {
-                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.Normal);
+                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.Creditors);
             }
 
             Guid assemblyId = Guid.Empty;
@@ -331,7 +331,7 @@ namespace OBVEVO.Model.Assembly
             if (!assemblyId.Equals(Guid.Empty))
             {
                 AssemblyAdapter assemblyAdapter = new AssemblyAdapter(assemblyId);
-                if (assemblyAdapter.Type != AssemblyType.General && assemblyAdapter.Type != AssemblyType.Absentee)
+                if (assemblyAdapter.Type != AssemblyType.Committee && assemblyAdapter.Type != AssemblyType.Builders)
                 {
                     countParticipant = assemblyAdapter.AssemblyParticipantList.Count(i => i.Registred);
                 }
@@ -354,11 +354,11 @@ namespace OBVEVO.Model.Assembly
 
             if (DeptorBO.IsBuilder(deptor.Deptor[0]))
             {
-                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.Owners);
+                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.BuilderCreditors);
             }
             else
             {
-                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.Normal);
+                assDS = AssemblyBO.GetFirstDoneAssembly(manDS.ManagerProcedure[0].manproc_id, AssemblyType.Creditors);
             }
 
             Guid assemblyId = Guid.Empty;
@@ -842,16 +842,16 @@ namespace OBVEVO.Model.Assembly
                     .Append("<b>Голосовали:</b> <br/>");
                 switch (agendaRow.типБюллетеня)
                 {
-                    case DBCommon.BulletinTypes.YesNoAbsentSingle:
+                    case BulletinTypes.Bulletin1:
                         appendBulletinVoteCountOnly(agendaRow, type, ref stringBuilder);
                         break;
-                    case DBCommon.BulletinTypes.Individual:
+                    case BulletinTypes.Bulletin2:
                         appendBulletinIndividual(agendaRow, type, ref stringBuilder);
                         break;
-                    case DBCommon.BulletinTypes.YesNoAbsentList:
+                    case BulletinTypes.Bulletin3:
                         appendBulletinVoteCountWithSum(agendaRow, ref stringBuilder);
                         break;
-                    case DBCommon.BulletinTypes.CommitedList:
+                    case BulletinTypes.Bulletin4:
                         appendBulletinIndividualWithSum(agendaRow, ref stringBuilder);
                         break;
                 }
@@ -912,16 +912,16 @@ namespace OBVEVO.Model.Assembly
                    .Append("<b>Голосовали:</b> <br/>");
                 switch (agendaRow.типБюллетеня)
                 {
-                    case DBCommon.BulletinTypes.YesNoAbsentSingle:
+                    case BulletinTypes.Bulletin1:
                         appendBulletinVoteCountOnly(agendaRow, type, ref stringBuilder);
                         break;
-                    case DBCommon.BulletinTypes.Individual:
+                    case BulletinTypes.Bulletin2:
                         appendBulletinIndividual(agendaRow, type, ref stringBuilder);
                         break;
-                    case DBCommon.BulletinTypes.YesNoAbsentList:
+                    case BulletinTypes.Bulletin3:
                         appendBulletinVoteCountWithSum(agendaRow, ref stringBuilder);
                         break;
-                    case DBCommon.BulletinTypes.CommitedList:
+                    case BulletinTypes.Bulletin4:
                         appendBulletinIndividualWithSum(agendaRow, ref stringBuilder);
                         break;
                 }
@@ -970,10 +970,10 @@ namespace OBVEVO.Model.Assembly
 
                 switch (agendaRow.типБюллетеня)
                 {
-                    case DBCommon.BulletinTypes.YesNoAbsentSingle:
+                    case BulletinTypes.Bulletin1:
                         appendBulletinVoteCountOnly(agendaRow, type, assemblyAdapter.IsAbsentee, assemblyAdapter.КоличествоРаботников, assemblyAdapter.КоличествоЗарегистрированных, ref stringBuilder);
                         break;
-                    case DBCommon.BulletinTypes.Individual:
+                    case BulletinTypes.Bulletin2:
                         appendBulletinIndividual(agendaRow, type, assemblyAdapter.IsAbsentee, assemblyAdapter.КоличествоРаботников, assemblyAdapter.КоличествоЗарегистрированных, ref stringBuilder);
                         break;
                 }
@@ -1025,7 +1025,7 @@ namespace OBVEVO.Model.Assembly
                 {
                     if (vr.ЗначениеОтвета == "yes")
                     {
-                        if (assemblyType == AssemblyType.General)
+                        if (assemblyType == AssemblyType.Committee)
                         {
                             // In a committee meeting votes are counted per member. The suffix
                             // after the count follows Russian plural agreement, but only counts of
@@ -1076,7 +1076,7 @@ namespace OBVEVO.Model.Assembly
                     }
                     if (vr.ЗначениеОтвета == "no")
                     {
-                        if (assemblyType == AssemblyType.General)
+                        if (assemblyType == AssemblyType.Committee)
                         {
                             stringBuilder.Append(string.Format("«ПРОТИВ»&#xA0;— {0}", vr.КоличествоГолосов));
                             if (vr.КоличествоГолосов == "1")
@@ -1114,7 +1114,7 @@ namespace OBVEVO.Model.Assembly
                     }
                     if (vr.ЗначениеОтвета == "absent")
                     {
-                        if (assemblyType == AssemblyType.General)
+                        if (assemblyType == AssemblyType.Committee)
                         {
                             stringBuilder.Append(string.Format("«ВОЗДЕРЖАЛИСЬ»&#xA0;— {0}", vr.КоличествоГолосов));
                             if (vr.КоличествоГолосов == "1")
@@ -1153,7 +1153,7 @@ namespace OBVEVO.Model.Assembly
             }
             else
             {
-                if (assemblyType == AssemblyType.General)
+                if (assemblyType == AssemblyType.Committee)
                 {
                     stringBuilder.Append("«ЗА»&#xA0;— ____ голосов<br/>");
                     stringBuilder.Append("«ПРОТИВ»&#xA0;— ____ голосов<br/>");
@@ -1189,7 +1189,7 @@ namespace OBVEVO.Model.Assembly
                 foreach (VoteResult vr in agenda.ВариантыГолосования)
                 {
                     stringBuilder.Append("<tr>");
-                    if (assemblyType == AssemblyType.General)
+                    if (assemblyType == AssemblyType.Committee)
                     {
                         stringBuilder.Append(string.Format(
                             "<td align=\"center\">{0}</td><td>&#xA0;{1}</td><td>&#xA0;{2} ", index.ToString(), vr.ЗначениеОтвета,
@@ -1582,7 +1582,7 @@ namespace OBVEVO.Model.Assembly
                        .Append("<p><b>Голосовали:</b> <br/>");
 
                     appendBulletinVoteCountOnly(newAgendaRow, type, ref stringBuilder);
-                    appendInvalidBulletines(stringBuilder, newAgendaRow, assemblyAdapter, DBCommon.BulletinTypes.YesNoAbsentSingle);
+                    appendInvalidBulletines(stringBuilder, newAgendaRow, assemblyAdapter, BulletinTypes.Bulletin1);
                     // An extra closing paragraph tag is added after the one that closes the
                     // "Решили" paragraph.
                     stringBuilder.Append("<b>Решили: ").Append(newAgendaRow.принятоеРешение).Append("</b></p>")
@@ -1661,16 +1661,16 @@ namespace OBVEVO.Model.Assembly
                            .Append("<b>Голосовали:</b> <br/>");
                         switch (agendaRow.типБюллетеня)
                         {
-                            case DBCommon.BulletinTypes.YesNoAbsentSingle:
+                            case BulletinTypes.Bulletin1:
                                 appendBulletinVoteCountOnly(agendaRow, type, ref stringBuilder);
                                 break;
-                            case DBCommon.BulletinTypes.Individual:
+                            case BulletinTypes.Bulletin2:
                                 appendBulletinIndividual(agendaRow, type, ref stringBuilder);
                                 break;
-                            case DBCommon.BulletinTypes.YesNoAbsentList:
+                            case BulletinTypes.Bulletin3:
                                 appendBulletinVoteCountWithSum(agendaRow, ref stringBuilder);
                                 break;
-                            case DBCommon.BulletinTypes.CommitedList:
+                            case BulletinTypes.Bulletin4:
                                 appendBulletinIndividualWithSum(agendaRow, ref stringBuilder);
                                 break;
                         }
@@ -1711,7 +1711,7 @@ namespace OBVEVO.Model.Assembly
                        .Append("<b>Голосовали:</b> <br/>");
 
                     appendBulletinVoteCountOnly(newAgendaRow, type, assemblyAdapter.IsAbsentee, assemblyAdapter.КоличествоРаботников, assemblyAdapter.КоличествоЗарегистрированных, ref stringBuilder);
-                    appendInvalidBulletines(stringBuilder, newAgendaRow, assemblyAdapter, DBCommon.BulletinTypes.YesNoAbsentSingle);
+                    appendInvalidBulletines(stringBuilder, newAgendaRow, assemblyAdapter, BulletinTypes.Bulletin1);
                     stringBuilder.Append("<b>Решили: ").Append(newAgendaRow.принятоеРешение).Append("</b></p>")
                    .Append("</p>");
                 }
@@ -1773,10 +1773,10 @@ namespace OBVEVO.Model.Assembly
 
                         switch (agendaRow.типБюллетеня)
                         {
-                            case DBCommon.BulletinTypes.YesNoAbsentSingle:
+                            case BulletinTypes.Bulletin1:
                                 appendBulletinVoteCountOnly(agendaRow, type, assemblyAdapter.IsAbsentee, assemblyAdapter.КоличествоРаботников, assemblyAdapter.КоличествоЗарегистрированных, ref stringBuilder);
                                 break;
-                            case DBCommon.BulletinTypes.Individual:
+                            case BulletinTypes.Bulletin2:
                                 appendBulletinIndividual(agendaRow, type, assemblyAdapter.IsAbsentee, assemblyAdapter.КоличествоРаботников, assemblyAdapter.КоличествоЗарегистрированных, ref stringBuilder);
                                 break;
                         }
@@ -1793,13 +1793,13 @@ namespace OBVEVO.Model.Assembly
             return stringBuilder.ToString();
         }
 
-        private void appendInvalidBulletines( StringBuilder stringBuilder, AgendaItem agendaRow, AssemblyAdapter adapter, DBCommon.BulletinTypes BulletineType)
+        private void appendInvalidBulletines( StringBuilder stringBuilder, AgendaItem agendaRow, AssemblyAdapter adapter, BulletinTypes BulletineType)
         {
             int invalidBulletineCount = 0;
             decimal invalidBullentineSum = 0;
             decimal invalidBullentinePersent = 0;
 
-            if (BulletineType == DBCommon.BulletinTypes.CommitedList)
+            if (BulletineType == BulletinTypes.Bulletin4)
             {
                 if (agendaRow.ГолосованиеПоВопросу != null)
                 {
@@ -1828,7 +1828,7 @@ namespace OBVEVO.Model.Assembly
                         UserVote itemvote = vote;
 
                         bool isNotValidBulletin;
-                        if (BulletineType == DBCommon.BulletinTypes.YesNoAbsentSingle)
+                        if (BulletineType == BulletinTypes.Bulletin1)
                         {
                             // A single yes/no/abstain ballot marks itself invalid through the
                             // answer value "discard". Every other ballot type uses the explicit
@@ -1849,7 +1849,7 @@ namespace OBVEVO.Model.Assembly
                             // For committee (General) and postal (Absentee) meetings only the
                             // count of invalid ballots is reported. No claim sum or percentage is
                             // added for those types.
-                            if (AssemblyBO.GetAssemblyType(adapter.AssemblyID) != AssemblyType.General && AssemblyBO.GetAssemblyType(adapter.AssemblyID) != AssemblyType.Absentee)
+                            if (AssemblyBO.GetAssemblyType(adapter.AssemblyID) != AssemblyType.Committee && AssemblyBO.GetAssemblyType(adapter.AssemblyID) != AssemblyType.Builders)
                             {
                                 addInvalidBulletines(adapter, agendaRow, itemvote.Id.ToString(),
                                                  ref invalidBullentineSum, ref invalidBullentinePersent);
@@ -1867,7 +1867,7 @@ namespace OBVEVO.Model.Assembly
             {
                 string invalidBulletin = "<p>";
                 string strPersent = GetTypeResultPercentage(adapter.Type, agendaRow.типРасчетаГолосов);
-                if (AssemblyBO.GetAssemblyType(adapter.AssemblyID) != AssemblyType.General && AssemblyBO.GetAssemblyType(adapter.AssemblyID) != AssemblyType.Absentee)
+                if (AssemblyBO.GetAssemblyType(adapter.AssemblyID) != AssemblyType.Committee && AssemblyBO.GetAssemblyType(adapter.AssemblyID) != AssemblyType.Builders)
                 {
                     // Russian plural agreement for the ballot count is chosen from the last digit
                     // only. For 11–14 this picks the singular or few form, so "11 бюллетень" is
@@ -1970,7 +1970,7 @@ namespace OBVEVO.Model.Assembly
                     result = "Голосование от числа голосов конкурсных кредиторов требования которых включены в реестр требований участников строительства";
                 }
             }
-            else if(type == AssemblyType.General)
+            else if(type == AssemblyType.Committee)
             {
                 result = "Решения принимаются большинством голосов от общего количества членов комитета кредиторов";
             }
@@ -2113,7 +2113,7 @@ namespace OBVEVO.Model.Assembly
                 ndItem.AppendChild(xdom.CreateElement("Number")).InnerText = (agendaRow.номерВсписке != "" && agendaRow.номерВсписке != null) ? agendaRow.номерВсписке : count.ToString();
                 XmlNode ndVariants = ndItem.AppendChild(xdom.CreateElement("Variants"));
 
-                if (agendaRow.типБюллетеня == DBCommon.BulletinTypes.Individual)
+                if (agendaRow.типБюллетеня == BulletinTypes.Bulletin2)
                 {
                     if (agendaRow.ВариантыГолосования != null)
                     {
@@ -2147,7 +2147,7 @@ namespace OBVEVO.Model.Assembly
                 ndItem.AppendChild(xdom.CreateElement("Decision")).AppendChild(xdom.CreateCDataSection(newAgendaRow.принятоеРешение.Replace("]]>", "]] >")));
                 ndItem.AppendChild(xdom.CreateElement("DecisionToVote")).InnerText = newAgendaRow.формулировкаРешения;
                 ndItem.AppendChild(xdom.CreateElement("InAgenda")).InnerText = "True";
-                ndItem.AppendChild(xdom.CreateElement("BulletinType")).InnerText = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypesHelper.BulletinCode(DBCommon.BulletinTypes.YesNoAbsentRequest);
+                ndItem.AppendChild(xdom.CreateElement("BulletinType")).InnerText = OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypesHelper.BulletinCode(BulletinTypes.Bulletin9);
                 ndItem.AppendChild(xdom.CreateElement("Number")).InnerText = (newAgendaRow.номерВсписке != "" && newAgendaRow.номерВсписке != null) ? newAgendaRow.номерВсписке : count.ToString();
                 ndItem.AppendChild(xdom.CreateElement("Variants"));
                 ndItem.AppendChild(xdom.CreateElement("IsPresentCalcPercent")).InnerText =
@@ -2444,7 +2444,7 @@ namespace OBVEVO.Model.Assembly
             }
             appendTag(output, xmldom, "date", assemblyAdapter.AssemblyDate.ToString("«d» MMMM yyyy г."));
             appendTag(output, xmldom, "time", assemblyAdapter.AssemblyDate.ToString("HH часов mm минут"));
-            if (assemblyAdapter.Type != AssemblyType.Absentee && !string.IsNullOrEmpty(assemblyAdapter.AcquaintanceAddress.AddressString))
+            if (assemblyAdapter.Type != AssemblyType.Builders && !string.IsNullOrEmpty(assemblyAdapter.AcquaintanceAddress.AddressString))
             {
                 appendTag(output, xmldom, "address_asq", xmlEncode(assemblyAdapter.AcquaintanceAddress.AddressString));
             }

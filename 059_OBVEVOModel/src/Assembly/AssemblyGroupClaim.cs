@@ -1,5 +1,4 @@
 using System;
-using OBVEVO.Domain.BO;
 using OBVEVO.Data.BO;
 
 namespace OBVEVO.Model.Assembly

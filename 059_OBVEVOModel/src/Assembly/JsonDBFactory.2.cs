@@ -22,7 +22,7 @@ namespace OBVEVO.Model.Assembly
         {
             log.WarnFormat("JsonDBFactory начали выполнение " + nameof(GetCreditorsThirdStageForNotification));
             List<NotifyMember> lstFinding = new List<NotifyMember>();
-            string statusIncludedCompletely = CodeAndDescriptionAttribute.GetDescription(StatusRepr.IncludedCompletely);
+            string statusIncludedCompletely = CodeAndDescriptionAttribute.GetDescription(StatusRepr.КонкурсныйКредитор);
             byte firstQueueAmount = 1,
                  secondQueueAmount = 2,
                  stageCode = 3;
@@ -49,8 +49,8 @@ namespace OBVEVO.Model.Assembly
         public static string GetCreditorsBuildersForNotification(System.Guid manProcId, System.DateTime assemblyDate)
         {
             log.WarnFormat("JsonDBFactory начали выполнение " + nameof(GetCreditorsBuildersForNotification));
-            string statusIncludedCompletely = CodeAndDescriptionAttribute.GetDescription(StatusRepr.IncludedCompletely),
-                   statusIncludedBuildings = CodeAndDescriptionAttribute.GetDescription(StatusRepr.IncludedBuilding);
+            string statusIncludedCompletely = CodeAndDescriptionAttribute.GetDescription(StatusRepr.КонкурсныйКредитор),
+                   statusIncludedBuildings = CodeAndDescriptionAttribute.GetDescription(StatusRepr.УчастникСтроительства);
             byte firstQueueAmount = 1,
                  secondQueueAmount = 2,
                  secondStage = 3,
@@ -191,7 +191,7 @@ namespace OBVEVO.Model.Assembly
             // For an additional-question meeting, only documents on the builder exclusion list are
             // taken from groups 14 and 15. These templates are added on top of the general list
             // built below, not in place of it.
-            if (assemblyType == AssemblyType.AdditionalQuestion)
+            if (assemblyType == AssemblyType.BuilderCreditors)
             {
                 var excludedBuilderIds = GetExcludedBuilderAssemblyDocumentIds();
                 descriptionGroup = 15;
@@ -216,15 +216,15 @@ namespace OBVEVO.Model.Assembly
             // types, including None and AdditionalQuestion, keep 10.
             descriptionGroup = 10;
             groupId = 10;
-            if (assemblyType == AssemblyType.ReConciliationAssembly)
+            if (assemblyType == AssemblyType.Builders)
             {
                 groupId = 14;
             }
-            if (assemblyType == AssemblyType.ReBuildingAssembly)
+            if (assemblyType == AssemblyType.Workers)
             {
                 groupId = 16;
             }
-            if (assemblyType == AssemblyType.AssemblyOfSales)
+            if (assemblyType == AssemblyType.Committee)
             {
                 groupId = 17;
             }
@@ -232,7 +232,7 @@ namespace OBVEVO.Model.Assembly
             // Only None and AdditionalQuestion also merge description group 10; with groupId 10
             // this loads the same group twice, and the GroupBy below removes repeated document_id
             // rows. The special types read only their own group.
-            if (assemblyType == AssemblyType.None || assemblyType == AssemblyType.AdditionalQuestion)
+            if (assemblyType == AssemblyType.Creditors || assemblyType == AssemblyType.BuilderCreditors)
             {
                 docsGroup = DocumentGroupValuesBO.GetTemplatesByGroupID(procedureId, Util.ConvertLongToGuid(groupId));
                 docsGroup.Merge(DocumentGroupValuesBO.GetTemplatesByGroupID(procedureId, Util.ConvertLongToGuid(descriptionGroup)));
@@ -245,7 +245,7 @@ namespace OBVEVO.Model.Assembly
             var excludedIds = GetExcludedAssemblyDocumentIds();
             // Document 10442 is kept out of sales meetings only. excludedIds is changed in place,
             // so GetExcludedAssemblyDocumentIds must return a list that allows Add.
-            if (assemblyType == AssemblyType.AssemblyOfSales)
+            if (assemblyType == AssemblyType.Committee)
             {
                 excludedIds.Add(Util.ConvertLongToGuid(10442));
             }
@@ -271,7 +271,7 @@ namespace OBVEVO.Model.Assembly
             // meeting also gets a report, and only for the three procedure ids listed. The other
             // types fall to the else branch and add the creditor registry, document 37, with an
             // action that depends on the procedure.
-            if (assemblyType == AssemblyType.AssemblyOfSales || assemblyType == AssemblyType.ReBuildingAssembly || assemblyType == AssemblyType.ReConciliationAssembly)
+            if (assemblyType == AssemblyType.Committee || assemblyType == AssemblyType.Workers || assemblyType == AssemblyType.Builders)
             {
                 templates.Add(new MeetingDocumentTemplate
                 {
@@ -279,7 +279,7 @@ namespace OBVEVO.Model.Assembly
                     ActionId = Util.ConvertLongToGuid(1126),
                     DocumentId = Util.ConvertLongToGuid(209)
                 });
-                if (assemblyType == AssemblyType.ReConciliationAssembly)
+                if (assemblyType == AssemblyType.Builders)
                 {
                     if (procedureId == zalnenexSalesManId)
                     {

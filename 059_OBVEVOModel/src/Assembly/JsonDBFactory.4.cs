@@ -233,7 +233,7 @@ namespace OBVEVO.Model.Assembly
         public static string GetBuilderCreditorsForNotification(Guid manProcId, Guid building_id, DateTime assemblyDate)
         {
             log.WarnFormat("JsonDBFactory начали выполнение GetBuilderCreditorsForNotification", Array.Empty<object>());
-            var statusPerson = CodeAndDescriptionAttribute.GetDescription(StatusRepr.Person);
+            var statusPerson = CodeAndDescriptionAttribute.GetDescription(StatusRepr.КонкурсныйКредитор);
             var notifyMembers = new List<NotifyMember>();
             var creditorRegistryDS = new CreditorRegistryDS();
             // Claims, registry rows and history for the building are loaded into one dataset,
@@ -262,7 +262,7 @@ namespace OBVEVO.Model.Assembly
                     // Only registry entries with at least one claim for this building are
                     // considered. sumByClaim is passed on but not read inside
                     // AddBuildersCreditorsForMembers.
-                    AddBuildersCreditorsForMembers(contactRows, notifyMembers, CodeAndDescriptionAttribute.GetDescription(StatusRepr.Organization), manProcId, sumByClaim, creditorRegistryDS, assemblyDate);
+                    AddBuildersCreditorsForMembers(contactRows, notifyMembers, CodeAndDescriptionAttribute.GetDescription(StatusRepr.УчастникСтроительства), manProcId, sumByClaim, creditorRegistryDS, assemblyDate);
                 }
             }
 
@@ -337,8 +337,8 @@ namespace OBVEVO.Model.Assembly
         public static string GetBuilderCreditorsForMembers(Guid manProcId, Guid building_id, DateTime assemblyDate)
         {
             log.WarnFormat("JsonDBFactory начали выполнение GetBuilderCreditorsForMembers", Array.Empty<object>());
-            var statusPerson = CodeAndDescriptionAttribute.GetDescription(StatusRepr.Person);
-            var statusOrganization = CodeAndDescriptionAttribute.GetDescription(StatusRepr.Organization);
+            var statusPerson = CodeAndDescriptionAttribute.GetDescription(StatusRepr.КонкурсныйКредитор);
+            var statusOrganization = CodeAndDescriptionAttribute.GetDescription(StatusRepr.УчастникСтроительства);
             var queuePart10 = (byte)10;
             var queuePart1 = (byte)1;
             var queuePart2 = (byte)2;

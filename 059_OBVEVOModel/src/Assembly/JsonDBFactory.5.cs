@@ -228,10 +228,10 @@ namespace OBVEVO.Model.Assembly
             {
                 new TypedAddress { TypeName = "Адрес АУ", Address = BuildManagerWorkAddress(managerID) },
                 new TypedAddress { TypeName = "Адрес должника", Address = BuildDebtorAddress(debtorID) },
-                new TypedAddress { TypeName = String.Format("Адрес предыдущего {0}",  (assemblyType == AssemblyType.Session ? "заседания" : "собрания"))   , Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.LastMeetingAddress) }  ,                
+                new TypedAddress { TypeName = String.Format("Адрес предыдущего {0}",  (assemblyType == AssemblyType.Committee ? "заседания" : "собрания"))   , Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.LastMeetingAddress) }  ,                
                 new TypedAddress { TypeName = "Адрес для корреспонденции", Address = LoadManagerCorAddress(managerID) },
-                new TypedAddress { TypeName = String.Format("Адрес ознакомления предыдущего {0}", (assemblyType == AssemblyType.Session ? "заседания" : "собрания")), Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.TreatmentAddress) },
-                new TypedAddress { TypeName = String.Format("Адрес ознакомления с результатами предыдущего {0}", (assemblyType == AssemblyType.Session ? "заседания" : "собрания")), Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.ResultAddress) }
+                new TypedAddress { TypeName = String.Format("Адрес ознакомления предыдущего {0}", (assemblyType == AssemblyType.Committee ? "заседания" : "собрания")), Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.TreatmentAddress) },
+                new TypedAddress { TypeName = String.Format("Адрес ознакомления с результатами предыдущего {0}", (assemblyType == AssemblyType.Committee ? "заседания" : "собрания")), Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.ResultAddress) }
 
 
             };

@@ -32,7 +32,7 @@ namespace OBVEVO.Model.Assembly
 			log.WarnFormat("JsonDBFactory начали выполнение GetAssemblyListByManProcByType");
 			List<ShortMeeting> listAssembly = new List<ShortMeeting>();
 			AssemblyDS.AssemblyRow assemblyRowCurrent = null;
-			if ((assemblyType == AssemblyType.Meeting || assemblyType == AssemblyType.Message || assemblyType == AssemblyType.ConvocationMeeting) && GetCurrentAssemblyDS(manProcID, assemblyType) != null)
+			if ((assemblyType == AssemblyType.Creditors || assemblyType == AssemblyType.Workers || assemblyType == AssemblyType.Builders) && GetCurrentAssemblyDS(manProcID, assemblyType) != null)
 			{
 				assemblyRowCurrent = GetCurrentAssemblyDS(manProcID, assemblyType).Assembly.FirstOrDefault();
 			}
@@ -45,11 +45,11 @@ namespace OBVEVO.Model.Assembly
 					IsAbsentee = assemblyRow.is_absentee,
 					IsRepeated = assemblyRow.is_repeated
 				};
-				if ((assemblyType == AssemblyType.Meeting || assemblyType == AssemblyType.Message || assemblyType == AssemblyType.ConvocationMeeting) && assemblyRowCurrent != null)
+				if ((assemblyType == AssemblyType.Creditors || assemblyType == AssemblyType.Workers || assemblyType == AssemblyType.Builders) && assemblyRowCurrent != null)
 				{
 					item.IsCurrent = (assemblyRowCurrent.assembly_date == assemblyRow.assembly_date);
 				}
-				if (assemblyType == AssemblyType.ConvocationMeeting)
+				if (assemblyType == AssemblyType.Builders)
 				{
 					var jsonItem = JsonConvert.DeserializeObject<Meeting>(assemblyRow.json);
 					item.BuildingName = jsonItem.MeetingBuilding?.Name;
@@ -61,7 +61,7 @@ namespace OBVEVO.Model.Assembly
 			return JsonConvert.SerializeObject(listAssembly, JsonDateSettings);
 		}
 
-		public static MemberAddress LastMeetingAddress(Guid manProcId, AssemblyType assemblyType, string currentMeetingDateStr, bool isEditAssembly, MeetingAddressType meetingAddressType = MeetingAddressType.MainData)
+		public static MemberAddress LastMeetingAddress(Guid manProcId, AssemblyType assemblyType, string currentMeetingDateStr, bool isEditAssembly, MeetingAddressType meetingAddressType = MeetingAddressType.MeetingAddress)
 		{
 			log.WarnFormat("JsonDBFactory начали выполнение LastAssemblyAddress");
 			var currentMeetingDate = DateTime.Parse(currentMeetingDateStr);
@@ -100,17 +100,17 @@ namespace OBVEVO.Model.Assembly
 			log.WarnFormat("JsonDBFactory закончили выполнение LastAssemblyAddress");
 			switch (meetingAddressType)
 			{
-				case MeetingAddressType.MainData:
+				case MeetingAddressType.MeetingAddress:
 					{
 						return lastMtg.MeetingAddress;
 					}
 
-				case MeetingAddressType.AcquaintanceData:
+				case MeetingAddressType.AcquaintanceAddress:
 					{
 						return lastMtg.AcquaintanceAddress;
 					}
 
-				case MeetingAddressType.ResultMeetingData:
+				case MeetingAddressType.ViewResultAddress:
 					{
 						if (lastMtg.ViewResult is null)
 						{
@@ -393,8 +393,8 @@ namespace OBVEVO.Model.Assembly
 		public static List<CreditorMember> GetCreditorsBuildersForMembers(Guid manProcId, DateTime assemblyDate)
 		{
 			log.WarnFormat("JsonDBFactory начали выполнение GetCreditorsBuildersForMembers");
-			string str1 = CodeAndDescriptionAttribute.GetDescription(StatusRepr.Confirmed);
-			string strExcluded = CodeAndDescriptionAttribute.GetDescription(StatusRepr.Excluded);
+			string str1 = CodeAndDescriptionAttribute.GetDescription(StatusRepr.КонкурсныйКредитор);
+			string strExcluded = CodeAndDescriptionAttribute.GetDescription(StatusRepr.УчастникСтроительства);
 			byte byQueuePart1 = 1;
 			byte byQueuePart2 = 2;
 			byte byQueuePart3 = 10;

@@ -1,4 +1,3 @@
-using OBVEVO.Domain.BO;
 
 namespace OBVEVO.Model.Assembly
 {

@@ -677,7 +677,7 @@ namespace OBVEVO.Model.Assembly {
         {
             get
             {
-                if (BulletinType == DBCommon.BulletinTypes.Дополнительный_вопрос)
+                if (BulletinType == OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin8)
                 {
                     return AdditionalQuestionNumber;                   
                 }
@@ -710,7 +710,7 @@ namespace OBVEVO.Model.Assembly {
 
         public bool IsPresentCalcPercent = true;
 
-        public DBCommon.BulletinTypes BulletinType;
+        public OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes BulletinType;
 
         /// <summary>
         /// Guid.Empty means the item is not tied to any bulletin user.
@@ -727,7 +727,7 @@ namespace OBVEVO.Model.Assembly {
         public bool    учетГолосовЗалогКредиторов;
         public bool    вопросБезГолосования;
         public string вопросБезГолосованияУстановлен;
-        public DBCommon.BulletinTypes типБюллетеня;
+        public OBVEVO.Domain.CreditorMeetings.Agenda.BulletinTypes типБюллетеня;
         public string формулировкаРешения;
         public IList формулировкаОтвета;
 
