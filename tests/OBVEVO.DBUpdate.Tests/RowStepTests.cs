@@ -5,6 +5,8 @@ using OBVEVO.DBUpdate.CourtDocumentsUpdate;
 using OBVEVO.DBUpdate.DebtorDebt;
 using OBVEVO.DBUpdate.ItemList;
 using OBVEVO.DBUpdate.ManagerProcedureUpdate;
+using OBVEVO.DBUpdate.UserDataExchangeOptionsUpdate;
+using OBVEVO.Model.DataExchange;
 using Xunit;
 
 /// <summary>The steps that fill new columns of existing rows, each on the tables it reads.</summary>
@@ -131,6 +133,27 @@ public class RowStepTests
             Assert.Equal(1L, db.Scalar("SELECT count(*) FROM DeptorsDebt WHERE NOT in_report"));
             Assert.Equal(1L, db.Scalar("SELECT count(*) FROM ItemList WHERE is_sale_paid"));
             Assert.Equal(1L, db.Scalar("SELECT count(*) FROM ItemList WHERE is_sale_paid AND is_personal AND item_sold"));
+        }
+    }
+
+    [Fact]
+    public void UsersExchangeFlagsBecomeTheirSettingsAndTheOldColumnsGo()
+    {
+        using (var db = new TestDatabase("CREATE TABLE UserList (user_id uuid PRIMARY KEY, data_exchange_settings text, download_efrsb_messages boolean, " +
+            "send_court_dates_to_google_calendar boolean, should_save_claims boolean, skip_claims_without_contact_data boolean)"))
+        {
+            Guid user = Guid.NewGuid();
+            db.Execute("INSERT INTO UserList VALUES (@p0, NULL, TRUE, FALSE, TRUE, FALSE)", user);
+
+            new UserDataExchangeOptionsUpdate().Update(db.Connection, null);
+
+            var settings = DataExchangeSettingsSerializer.DeserializeSettings((string)db.Scalar("SELECT data_exchange_settings FROM UserList"));
+            Assert.True(settings.DownloadEfrsbMessage);
+            Assert.False(settings.SendCourtDatesToGoogleCalendar);
+            Assert.True(settings.ShouldSaveClaims);
+            Assert.False(settings.SkipClaimsWithoutContactData);
+            Assert.True(settings.GetCourtDates && settings.SaveCourtDocs);
+            Assert.Equal(2L, db.Scalar("SELECT count(*) FROM information_schema.columns WHERE table_name = 'userlist'"));
         }
     }
 }
