@@ -1429,3 +1429,271 @@ CREATE TABLE Suggestion (
     suggestion_text text
 );
 
+
+-- ===== DBCommon reference tables: ItemGroup (DBCommon.SystemItemGroups, SystemPersonalItemGroups) =====
+-- The system groups of the estate; 00000016-0000001D are also the citizen's property groups.
+INSERT INTO ItemGroup (group_id, name, iscustom, is_personal_property_group) VALUES
+    ('00000001-0000-0000-0000-000000000000', 'ShowAll', false, false),
+    ('00000002-0000-0000-0000-000000000000', 'Здания', false, false),
+    ('00000003-0000-0000-0000-000000000000', 'Сооружения', false, false),
+    ('00000004-0000-0000-0000-000000000000', 'Транспортные средства', false, false),
+    ('00000005-0000-0000-0000-000000000000', 'Машины и оборудование', false, false),
+    ('00000006-0000-0000-0000-000000000000', 'Прочие', false, false),
+    ('00000007-0000-0000-0000-000000000000', 'Нематериальные активы', false, false),
+    ('00000008-0000-0000-0000-000000000000', 'Долгосрочные финансовые вложения', false, false),
+    ('00000009-0000-0000-0000-000000000000', 'Запасы', false, false),
+    ('0000000a-0000-0000-0000-000000000000', 'Краткосрочные финансовые вложения', false, false),
+    ('0000000b-0000-0000-0000-000000000000', 'НДС (Налог на добавленную стоимость)', false, false),
+    ('0000000c-0000-0000-0000-000000000000', 'Денежные средства', false, false),
+    ('0000000d-0000-0000-0000-000000000000', 'Незавершенное строительство', false, false),
+    ('0000000e-0000-0000-0000-000000000000', 'Незавершенное производство', false, false),
+    ('0000000f-0000-0000-0000-000000000000', 'Дебиторская задолженность', false, false),
+    ('00000010-0000-0000-0000-000000000000', 'Основные средства', false, false),
+    ('00000011-0000-0000-0000-000000000000', 'Прочие оборотные активы', false, false),
+    ('00000012-0000-0000-0000-000000000000', 'Готовая продукция', false, false),
+    ('00000013-0000-0000-0000-000000000000', 'Прочие внеоборотные активы', false, false),
+    ('00000014-0000-0000-0000-000000000000', 'Земельный участок', false, false),
+    ('00000015-0000-0000-0000-000000000000', 'Изолированное помещение', false, false),
+    ('00000016-0000-0000-0000-000000000000', 'Недвижимое имущество', false, true),
+    ('00000017-0000-0000-0000-000000000000', 'Движимое имущество', false, true),
+    ('00000018-0000-0000-0000-000000000000', 'Денежные средства', false, true),
+    ('00000019-0000-0000-0000-000000000000', 'Акции и иное участие в коммерческих организациях', false, true),
+    ('0000001a-0000-0000-0000-000000000000', 'Иные ценные бумаги', false, true),
+    ('0000001b-0000-0000-0000-000000000000', 'Ценное имущество', false, true),
+    ('0000001c-0000-0000-0000-000000000000', 'Дебиторская задолженность', false, true),
+    ('0000001d-0000-0000-0000-000000000000', 'Исключительные права на результаты интеллектуальной деятельности и приравненные к ним средства индивидуализации', false, true);
+
+-- ===== GARTARO monitoring, EFRSB, procedure status, background tasks, mail marks, task robot =====
+-- Tables of the GARTARO parts' own DAOs and DataSets (columns as their SQL and the EfrsbDemandDS
+-- schema use them).
+
+-- Completion result of a procedure (064 ProcedureStatusDAO); its status is ManagerProcedure.procedure_status.
+CREATE TABLE ManagerProcedureFinish (
+    manproc_id uuid PRIMARY KEY,
+    court_act text,
+    court_date timestamp,
+    court_name text,
+    resolution_date timestamp,
+    release_type text,
+    release_text text,
+    definition_type text
+);
+
+-- EFRSB publications a procedure needs or has (091 EfrsbDemandDAO, GARTARO.EFRSB.DB.Datasets.EfrsbDemandDS).
+CREATE TABLE EfrsbDemand (
+    id uuid PRIMARY KEY,
+    manager_procedure_id uuid,
+    item_id uuid,
+    debtor_id uuid,
+    message_number varchar(50),
+    message_date timestamp,
+    message_efrsb_identity uuid,
+    message_type smallint,
+    message_arbitral_decree_type smallint,
+    date_need_occurrence timestamp,
+    date_estimated timestamp,
+    item_type smallint
+);
+
+-- Queue of the background-tasks console (090 BackgroundTasksDAO).
+CREATE TABLE BackgroundTasks (
+    id uuid PRIMARY KEY,
+    author_id uuid,
+    task_number integer,
+    task_date_start timestamp,
+    task_date_finish timestamp,
+    task_date_last_update timestamp,
+    task_planned_completion_time integer,
+    task_current_status smallint,
+    task_operation_type smallint,
+    task_operation_json text,
+    task_details_log_json text
+);
+
+-- Marks of incoming mail (088 MailMarkDAO): fixed slots that the user names and colours; MailIn.code_mark points at one.
+CREATE TABLE MailMark (
+    code_number smallint PRIMARY KEY,
+    name text,
+    color_code text
+);
+INSERT INTO MailMark (code_number) VALUES (1), (2), (3), (4), (5), (6), (7), (8);
+
+-- Roles of users in project groups (043: groups the current user has no access to).
+CREATE TABLE ProjectGroupUserRole (
+    project_group_id integer,
+    user_id uuid,
+    role_id integer
+);
+
+-- EFRSB messages loaded for a debtor (126 task robot).
+CREATE TABLE ElrolorMessages (
+    debtor_id uuid,
+    revision integer,
+    body text,
+    publish_date timestamp,
+    message_type text,
+    message_number text
+
+-- ===== Creditors' claims registry (read by the GARTARO current-claims, meetings and property parts) =====
+-- One registry entry per creditor and queue of a procedure; claims hang under it, payments under
+-- the claims. queue: 1-3 register queues (part 1 secured, 2 unsecured), 4x/50 claims that do not
+-- vote, 10/100 builders' claims, 11-15 current (post-petition) claims of queues 1-5.
+CREATE TABLE CreditorRegistry (
+    registry_id       uuid PRIMARY KEY,
+    contact_id        uuid REFERENCES Contact (contact_id),
+    manproc_id        uuid,
+    building_id       uuid,
+    creditor_no       integer,
+    number_line       integer,
+    queue             smallint,
+    part              smallint,
+    date_in           timestamp,
+    root_id           uuid,
+    author            uuid,
+    note              text,
+    save_changed_date timestamp
+);
+
+-- Kinds of claims (commitment_id of a claim); non_voting kinds give no vote at meetings.
+CREATE TABLE Commitment (
+    commitment_id uuid PRIMARY KEY,
+    name          varchar(255),
+    non_voting    boolean NOT NULL DEFAULT false
+);
+
+-- A claim; a changed claim is a new row (prev_id/next_id, root_id = the first row's claim_id).
+CREATE TABLE CreditorClaim (
+    claim_id              uuid PRIMARY KEY,
+    registry_id           uuid REFERENCES CreditorRegistry (registry_id),
+    date_in               timestamp,
+    include               boolean NOT NULL DEFAULT true,
+    claim_date            timestamp,
+    claim_no              integer,
+    claim_ref_id          uuid,
+    claim_sum             numeric(19,4) NOT NULL DEFAULT 0,
+    building_info         text,
+    building_sum          numeric(19,4) NOT NULL DEFAULT 0,
+    building_rest         numeric(19,4) NOT NULL DEFAULT 0,
+    building_premise_info text,
+    number_line           integer,
+    perc_rate             numeric(19,4),
+    perc_period           varchar(50),
+    commitment            text,
+    claim                 text,
+    note                  text,
+    reason                text,
+    exclude_date          timestamp,
+    exclude_reason        text,
+    author                uuid,
+    root_id               uuid,
+    prev_id               uuid,
+    next_id               uuid,
+    canvote               boolean NOT NULL DEFAULT true,
+    status                integer,
+    datetime_added        timestamp,
+    commitment_id         uuid REFERENCES Commitment (commitment_id),
+    claim_group_id        uuid,
+    is_archive            boolean NOT NULL DEFAULT false,
+    prev_group_id         uuid,
+    comment               text,
+    receipt_date          timestamp,
+    casebook_doc_id       uuid,
+    transaction_id        uuid,
+    man_proc_team_id      uuid,
+    claim_is_note_vote    boolean NOT NULL DEFAULT false,
+    save_changed_date     timestamp,
+    is_mortgaged_property boolean NOT NULL DEFAULT false
+);
+
+-- Payments on a claim; outcome_id is the money transaction that paid it.
+CREATE TABLE CreditorClaimHistory (
+    hist_id      uuid PRIMARY KEY,
+    claim_id     uuid REFERENCES CreditorClaim (claim_id),
+    number_line  integer,
+    date_in      timestamp,
+    date_paid    timestamp,
+    comment      text,
+    sum_paid     numeric(19,4) NOT NULL DEFAULT 0,
+    link_to_next varchar(255),
+    outcome_id   uuid
+);
+
+-- Money transactions of the procedure, as far as the claim payments read them.
+CREATE TABLE AccountTransaction (
+    transaction_id       uuid PRIMARY KEY,
+    manproc_id           uuid,
+    outcome_is_confirmed boolean NOT NULL DEFAULT false
+);
+
+-- Creditors' representatives at meetings.
+CREATE TABLE AssemblyRepresentative (
+    repr_id             uuid PRIMARY KEY,
+    manproc_id          uuid,
+    debtor_id           uuid,
+    creditor_contact_id uuid,
+    name                text,
+    status              integer NOT NULL DEFAULT 0,
+    document            text
+);
+
+-- ===== Estate: item groups and items (personal property of a debtor-citizen: is_personal rows) =====
+CREATE TABLE ItemGroup (
+    group_id                   uuid PRIMARY KEY,
+    name                       varchar(255),
+    iscustom                   boolean NOT NULL DEFAULT false,
+    group_type                 integer NOT NULL DEFAULT 0,
+    kind                       integer NOT NULL DEFAULT 0,
+    report_order_by            integer,
+    showall                    boolean NOT NULL DEFAULT false,
+    is_personal_property_group boolean NOT NULL DEFAULT false
+);
+
+CREATE TABLE ItemList (
+    item_id               uuid PRIMARY KEY,
+    manproc_id            uuid,
+    group_id              uuid REFERENCES ItemGroup (group_id),
+    item_number           integer,
+    name                  varchar(255),
+    inventory_number      varchar(50),
+    made_year             integer,
+    quantity              double precision,
+    price_balance         double precision,
+    price_permanent       double precision,
+    price_estimation      double precision,
+    price_sold            double precision,
+    price_manager         double precision,
+    item_exclude          boolean NOT NULL DEFAULT false,
+    reason_for_exclusion  text,
+    item_deposit          boolean NOT NULL DEFAULT false,
+    owned_by_mortgagee    boolean NOT NULL DEFAULT false,
+    item_sold             boolean NOT NULL DEFAULT false,
+    comment               text,
+    claim_id              uuid,
+    date_sold             timestamp,
+    sold_contract_number  varchar(255),
+    item_sum              double precision,
+    valuta                varchar(50),
+    bank                  uuid,
+    type6                 integer,
+    is_write_off          boolean NOT NULL DEFAULT false,
+    write_off_reason      text,
+    write_off_date        timestamp,
+    is_available          boolean NOT NULL DEFAULT true,
+    at_balance            boolean NOT NULL DEFAULT false,
+    author                uuid,
+    tag                   integer,
+    json                  text,
+    has_pinned_file       boolean NOT NULL DEFAULT false,
+    is_personal           boolean NOT NULL DEFAULT false,
+    report_string         text,
+    inventory_report      text,
+    method_implementation text,
+    is_sale_paid          boolean NOT NULL DEFAULT false
+);
+
+-- Items pledged for claims.
+CREATE TABLE ItemListCreditorClaim (
+    item_id  uuid REFERENCES ItemList (item_id),
+    claim_id uuid REFERENCES CreditorClaim (claim_id),
+    PRIMARY KEY (item_id, claim_id)
+);
