@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using OBVEVO.DBUpdate.AppointmentUpdate;
 using OBVEVO.DBUpdate.ContactUpdate;
 using OBVEVO.DBUpdate.CourtDocumentsUpdate;
 using OBVEVO.DBUpdate.DebtorDebt;
@@ -154,6 +155,21 @@ public class RowStepTests
             Assert.False(settings.SkipClaimsWithoutContactData);
             Assert.True(settings.GetCourtDates && settings.SaveCourtDocs);
             Assert.Equal(2L, db.Scalar("SELECT count(*) FROM information_schema.columns WHERE table_name = 'userlist'"));
+        }
+    }
+
+    [Fact]
+    public void TasksWithoutAnEndEndWhenTheyStart()
+    {
+        using (var db = new TestDatabase("CREATE TABLE Appointments (appointment_id uuid PRIMARY KEY, appointment_date timestamp, appointment_end_date timestamp)"))
+        {
+            db.Execute("INSERT INTO Appointments VALUES (gen_random_uuid(), '2020-05-01 10:00', NULL), (gen_random_uuid(), '2020-05-02 10:00', '2020-05-03 18:00')");
+
+            new UpdateAppointments31303to3140().Update(db.Connection, null);
+
+            Assert.Equal(0L, db.Scalar("SELECT count(*) FROM Appointments WHERE appointment_end_date IS NULL"));
+            Assert.Equal(new DateTime(2020, 5, 3, 18, 0, 0), db.Scalar("SELECT appointment_end_date FROM Appointments WHERE appointment_date = '2020-05-02 10:00'"));
+            Assert.Equal(new DateTime(2020, 5, 1, 10, 0, 0), db.Scalar("SELECT appointment_end_date FROM Appointments WHERE appointment_date = '2020-05-01 10:00'"));
         }
     }
 }
