@@ -27,7 +27,7 @@ public class ProcedureStepTests
     public void ActionsPlannedByHandBecomeTasksOnce()
     {
         using (var db = new TestDatabase(Procedures +
-            "CREATE TABLE Action (action_id uuid PRIMARY KEY, procedure_id uuid, name text, description text, recommendations text, " +
+            "CREATE TABLE ActionList (action_id uuid PRIMARY KEY, procedure_id uuid, manproc_id uuid, name text, description text, recommendations text, " +
             "priority int, deadline int, from_date text);" +
             "CREATE TABLE ActionStatus (action_id uuid, manproc_id uuid, planned_date timestamp, done_action boolean);" +
             "CREATE TABLE Appointments (appointment_id uuid PRIMARY KEY, author_id uuid, short_description text, description text, manproc_id uuid, " +
@@ -36,12 +36,13 @@ public class ProcedureStepTests
         {
             Guid type = Guid.NewGuid();
             var (procedure, deptor) = AddProcedure(db, type);
-            Guid manual = Guid.NewGuid(), computed = Guid.NewGuid(), done = Guid.NewGuid();
-            db.Execute("INSERT INTO Action VALUES (@p0, @p3, 'Инвентаризация', 'ст. 129', 'Провести инвентаризацию', 2, 0, NULL), " +
-                       "(@p1, @p3, 'Публикация', 'ст. 128', 'Опубликовать', 1, 1, 'procedure_start'), " +
-                       "(@p2, @p3, 'Уведомление', 'ст. 64', 'Уведомить', 1, 0, NULL)", manual, computed, done, type);
-            db.Execute("INSERT INTO ActionStatus VALUES (@p0, @p3, '2020-02-15', FALSE), (@p1, @p3, '2020-02-20', FALSE), (@p2, @p3, '2020-02-25', TRUE)",
-                manual, computed, done, procedure);
+            Guid manual = Guid.NewGuid(), computed = Guid.NewGuid(), done = Guid.NewGuid(), foreign = Guid.NewGuid();
+            db.Execute("INSERT INTO ActionList VALUES (@p0, @p3, NULL, 'Инвентаризация', 'ст. 129', 'Провести инвентаризацию', 2, 0, NULL), " +
+                       "(@p1, @p3, NULL, 'Публикация', 'ст. 128', 'Опубликовать', 1, 1, 'procedure_start'), " +
+                       "(@p2, @p3, NULL, 'Уведомление', 'ст. 64', 'Уведомить', 1, 0, NULL), " +
+                       "(@p4, @p3, gen_random_uuid(), 'Чужое', '', '', 1, 0, NULL)", manual, computed, done, type, foreign);
+            db.Execute("INSERT INTO ActionStatus VALUES (@p0, @p3, '2020-02-15', FALSE), (@p1, @p3, '2020-02-20', FALSE), (@p2, @p3, '2020-02-25', TRUE), (@p4, @p3, '2020-02-26', FALSE)",
+                manual, computed, done, procedure, foreign);
 
             new UpdateAppointments().Update(db.Connection);
             new UpdateAppointments().Update(db.Connection);

@@ -12,7 +12,7 @@ namespace OBVEVO.DBUpdate.AppointmentUpdate
     /// <summary>
     /// Update step of release 3.96, which brought the planning tasks: every procedure gets a task
     /// for each of its unfinished actions whose date was planned by hand (ActionAppointmentCreator
-    /// picks them), unless the procedure already has a task for that action.
+    /// picks them) among the actions of its procedure type and its own, unless the procedure already has a task for that action.
     /// </summary>
     public class UpdateAppointments
     {
@@ -27,7 +27,8 @@ namespace OBVEVO.DBUpdate.AppointmentUpdate
             {
                 var actions = new ActionDS();
                 StepCommands.Fill(actions, "Action", connection, null,
-                    "SELECT * FROM Action WHERE procedure_id = @procedure_id", "@procedure_id", procedure.procedure_id);
+                    "SELECT * FROM ActionList WHERE procedure_id = @procedure_id AND (manproc_id IS NULL OR manproc_id = @manproc_id)",
+                    "@procedure_id", procedure.procedure_id, "@manproc_id", procedure.manproc_id);
                 List<ActionStatus> statuses = StepCommands.Select(connection, null,
                         "SELECT action_id, planned_date, done_action FROM ActionStatus WHERE manproc_id = @manproc_id AND planned_date IS NOT NULL",
                         "@manproc_id", procedure.manproc_id).Rows.Cast<DataRow>()
