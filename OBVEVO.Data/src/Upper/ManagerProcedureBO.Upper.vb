@@ -2,12 +2,6 @@ Namespace BO
 
     Partial Public NotInheritable Class ManagerProcedureBO
 
-        ''' <summary>Writes the biddings (json_biddings) of the changed procedures, the columns release 3.94 had.</summary>
-        Public Shared Sub Update394(ByVal ds As ManagerProcedureDS)
-            Dim adapter As New UpperTableAdapter("ManagerProcedure", "SELECT * FROM ManagerProcedure", "manproc_id")
-            adapter.UpdateColumns(ds.ManagerProcedure, "ManagerProcedure", "manproc_id", "json_biddings")
-        End Sub
-
         ''' <summary>
         ''' Makes the meeting the current one of its kind in the procedure of the manager, procedure
         ''' type and debtor: creditors' meetings in assembly_id, builders' in builder_assembly_id,

@@ -104,30 +104,6 @@ Namespace BO
 
     End Class
 
-    ''' <summary>The managers (Manager rows).</summary>
-    Partial Public NotInheritable Class ManagerBO
-
-        Public Shared Function GetAll(ByVal transaction As IDbTransaction) As ManagerDS
-            Dim result As New ManagerDS()
-            Dim adapter As New UpperTableAdapter("Manager", "SELECT M.* FROM Manager AS M", "manager_id") With {.Transaction = transaction}
-            adapter.Fill(result.Manager, "ORDER BY M.lastname, M.firstname")
-            Return result
-        End Function
-
-    End Class
-
-    ''' <summary>The users of the program (UserList rows).</summary>
-    Partial Public NotInheritable Class UserBO
-
-        Public Shared Function GetAll(ByVal connection As IDbConnection) As UserDS
-            Dim result As New UserDS()
-            Dim adapter As New UpperTableAdapter("UserList", "SELECT U.* FROM UserList AS U", "user_id") With {.Connection = connection}
-            adapter.Fill(result.User, "ORDER BY U.login")
-            Return result
-        End Function
-
-    End Class
-
 End Namespace
 
 ''' <summary>The court acts of the procedures (CourtDocuments rows); callers name it OBVEVO.Data.CourtDocumentsBO.</summary>
