@@ -165,7 +165,7 @@ namespace GARTARO.EFRSB.DB.Datasets {
         
         [System.Serializable()]
         [System.Diagnostics.DebuggerStepThrough()]
-        public class EfrsbDemandDataTable : System.Data.DataTable, System.Collections.IEnumerable {
+        public class EfrsbDemandDataTable : System.Data.TypedTableBase<EfrsbDemandRow> {
             
             private System.Data.DataColumn columnid;
             
@@ -192,7 +192,8 @@ namespace GARTARO.EFRSB.DB.Datasets {
             private System.Data.DataColumn columnitem_type;
             
             internal EfrsbDemandDataTable() : 
-                    base("EfrsbDemand") {
+                    base() {
+                this.TableName = "EfrsbDemand";
                 this.InitClass();
             }
             
@@ -202,7 +203,8 @@ namespace GARTARO.EFRSB.DB.Datasets {
             }
             
             internal EfrsbDemandDataTable(System.Data.DataTable table) : 
-                    base(table.TableName) {
+                    base() {
+                this.TableName = table.TableName;
                 if ((table.CaseSensitive != table.DataSet.CaseSensitive)) {
                     this.CaseSensitive = table.CaseSensitive;
                 }
@@ -336,10 +338,6 @@ namespace GARTARO.EFRSB.DB.Datasets {
             public EfrsbDemandRow FindByid(System.Guid id) {
                 return ((EfrsbDemandRow)(this.Rows.Find(new object[] {
                             id})));
-            }
-            
-            public System.Collections.IEnumerator GetEnumerator() {
-                return this.Rows.GetEnumerator();
             }
             
             public override System.Data.DataTable Clone() {

@@ -10,10 +10,7 @@ using GARTARO.EFRSB.DB.Datasets;
 using GARTARO.MoveProcedure.Common;
 using GARTARO.MoveProcedure.RItoUD.DAO;
 using GARTARO.MoveProcedure.Models;
-using GARTARO.MoveProcedure.Messages;
 using System;
-using GARTARO.Common;
-using GARTARO.MoveProcedure.ErrorCodes;
 using GARTARO.MoveProcedure.RItoUD.Models;
 using GARTARO.MoveProcedure.AllProcedureTypes.BO;
 using GARTARO.MoveProcedure.FileStorage.BO;
@@ -1195,10 +1192,10 @@ namespace GARTARO.MoveProcedure.RItoUD.BO
         {
             var appointmentDao = new AppointmentDAO(_conn);
             var appointments = appointmentDao.GetAppointmentsByManprocId(oldManprocId, _tr);
-            var meetingAppointments = new int[] { (int)AppointmentType.MeetingOfCreditors, (int)AppointmentType.MeetingOfCommittee };
+            var meetingAppointments = new int[] { (int)AppointmentType.Assembly, (int)AppointmentType.Assembly };
             // Event appointments were created from actions in CreateProcedureUD, so copying them
             // again would duplicate them.
-            var exceptedAppointment = (int)AppointmentType.Event; // Они создаются в методе выше, поэтому их не копируем
+            var exceptedAppointment = (int)AppointmentType.Action; // Они создаются в методе выше, поэтому их не копируем
             foreach (var appointment in appointments)
             {
                 if (appointment.Type != exceptedAppointment)

@@ -129,7 +129,7 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     "fedresurs_message_num"
                 };
 
-                var insertColumns = conn.GetTableColumns("AccountTransaction")
+                var insertColumns = DBCommandsHelper.GetTableColumns(conn, "AccountTransaction")
                     .Select(c => c.ColumnName)
                     .Where(c => !excludeColumns.Contains(c))
                     .OrderBy(c => c);

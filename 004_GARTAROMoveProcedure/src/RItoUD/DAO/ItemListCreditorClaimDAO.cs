@@ -1,5 +1,4 @@
 using GARTARO.DBHelpers;
-using GARTARO.Domain.Modules.MP;
 using GARTARO.MoveProcedure.RItoUD.Models;
 using System;
 using System.Collections.Generic;
@@ -49,7 +48,7 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
 
                     // Rows are mapped to ItemListCreditorClaimIds by GetAllRowsToObjectList; the
                     // selected columns item_id and claim_id are what it receives.
-                    return cmd.GetAllRowsToObjectList<ItemListCreditorClaimIds>();
+                    return DBCommandsHelper.GetAllRowsToObjectList<ItemListCreditorClaimIds>(cmd);
                 }
             }
             catch (Exception ex)

@@ -171,7 +171,7 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
 
                     // Rows are mapped to PersonalItemListIds, which receives item_id, claim_id and
                     // json.
-                    return cmd.GetAllRowsToObjectList<PersonalItemListIds>();
+                    return DBCommandsHelper.GetAllRowsToObjectList<PersonalItemListIds>(cmd);
                 }
             }
             catch (Exception ex)

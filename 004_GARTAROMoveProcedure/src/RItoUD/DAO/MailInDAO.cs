@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Text;
 using GARTARO.MoveProcedure.Models;
+using GARTARO.DBHelpers;
 using static GARTARO.DBHelpers.DBCommandsHelper;
 
 namespace GARTARO.MoveProcedure.RItoUD.DAO
@@ -86,7 +87,7 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     {
                         cmd.Transaction = tr;
                     }
-                    AddParameterWithValue(cmd, "@manproc_id", DbType.Guid, manProcId);
+                    cmd.AddParameterWithValue("@manproc_id", DbType.Guid, manProcId);
                     using (var reader = cmd.ExecuteReader())
                     {
                         while (reader.Read())
@@ -135,13 +136,13 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                 {
                     cmd.CommandText = sb.ToString();
                     cmd.Transaction = tr;
-                    AddParameterWithValue(cmd, "@new_mail_id", DbType.Guid, newInfo.Id);
-                    AddParameterWithValue(cmd, "@new_manproc_id", DbType.Guid, newInfo.ManProcId);
+                    cmd.AddParameterWithValue("@new_mail_id", DbType.Guid, newInfo.Id);
+                    cmd.AddParameterWithValue("@new_manproc_id", DbType.Guid, newInfo.ManProcId);
                     // A null AuthorId or ClaimId is sent through DbValue so the column receives a
                     // database NULL.
-                    AddParameterWithValue(cmd, "@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
-                    AddParameterWithValue(cmd, "@new_claim_id", DbType.Guid, DbValue(newInfo.ClaimId));
-                    AddParameterWithValue(cmd, "@old_mail_id", DbType.Guid, oldId);
+                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
+                    cmd.AddParameterWithValue("@new_claim_id", DbType.Guid, DbValue(newInfo.ClaimId));
+                    cmd.AddParameterWithValue("@old_mail_id", DbType.Guid, oldId);
                     cmd.ExecuteNonQuery();
                 }
             }
@@ -170,13 +171,13 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     cmd.Transaction = tr;
                     if (info.ReplyId.HasValue)
                     {
-                        AddParameterWithValue(cmd, "@reply_id", DbType.Guid, info.ReplyId);
+                        cmd.AddParameterWithValue("@reply_id", DbType.Guid, info.ReplyId);
                     }
                     else
                     {
-                        AddParameterWithValue(cmd, "@reply_id", DbType.Guid, DBNull.Value);
+                        cmd.AddParameterWithValue("@reply_id", DbType.Guid, DBNull.Value);
                     }
-                    AddParameterWithValue(cmd, "@mail_id", DbType.Guid, info.Id);
+                    cmd.AddParameterWithValue("@mail_id", DbType.Guid, info.Id);
                     cmd.ExecuteNonQuery();
                 }
             }

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Text;
 using GARTARO.MoveProcedure.Models;
+using GARTARO.DBHelpers;
 using static GARTARO.DBHelpers.DBCommandsHelper;
 
 namespace GARTARO.MoveProcedure.RItoUD.DAO
@@ -75,7 +76,7 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     {
                         cmd.Transaction = tr;
                     }
-                    AddParameterWithValue(cmd, "@manproc_id", DbType.Guid, manProcId);
+                    cmd.AddParameterWithValue("@manproc_id", DbType.Guid, manProcId);
                     using (var reader = cmd.ExecuteReader())
                     {
                         while (reader.Read())
@@ -116,10 +117,10 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                 {
                     cmd.CommandText = sb.ToString();
                     cmd.Transaction = tr;
-                    AddParameterWithValue(cmd, "@new_mail_id", DbType.Guid, newInfo.Id);
-                    AddParameterWithValue(cmd, "@new_manproc_id", DbType.Guid, newInfo.ManProcId);
-                    AddParameterWithValue(cmd, "@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
-                    AddParameterWithValue(cmd, "@old_mail_id", DbType.Guid, oldMailId);
+                    cmd.AddParameterWithValue("@new_mail_id", DbType.Guid, newInfo.Id);
+                    cmd.AddParameterWithValue("@new_manproc_id", DbType.Guid, newInfo.ManProcId);
+                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
+                    cmd.AddParameterWithValue("@old_mail_id", DbType.Guid, oldMailId);
                     cmd.ExecuteNonQuery();
                 }
             }

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Text;
 using GARTARO.MoveProcedure.Models;
+using GARTARO.DBHelpers;
 using static GARTARO.DBHelpers.DBCommandsHelper;
 
 namespace GARTARO.MoveProcedure.RItoUD.DAO
@@ -78,7 +79,7 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     {
                         cmd.Transaction = tr;
                     }
-                    AddParameterWithValue(cmd, "@manproc_id", DbType.Guid, manProcId);
+                    cmd.AddParameterWithValue("@manproc_id", DbType.Guid, manProcId);
                     using (var reader = cmd.ExecuteReader())
                     {
                         while (reader.Read())
@@ -136,14 +137,14 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                 {
                     cmd.CommandText = sb.ToString();
                     cmd.Transaction = tr;
-                    AddParameterWithValue(cmd, "@new_mail_id", DbType.Guid, newInfo.Id);
-                    AddParameterWithValue(cmd, "@new_manproc_id", DbType.Guid, newInfo.ManProcId);
-                    AddParameterWithValue(cmd, "@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
+                    cmd.AddParameterWithValue("@new_mail_id", DbType.Guid, newInfo.Id);
+                    cmd.AddParameterWithValue("@new_manproc_id", DbType.Guid, newInfo.ManProcId);
+                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
                     // A null registry or transaction in newInfo is written as database NULL
                     // through DbValue.
-                    AddParameterWithValue(cmd, "@new_mail_registry_id", DbType.Guid, DbValue(newInfo.MailRegistryId));
-                    AddParameterWithValue(cmd, "@transaction_id", DbType.Guid, DbValue(newInfo.TransactionId));
-                    AddParameterWithValue(cmd, "@old_mail_id", DbType.Guid, oldId);
+                    cmd.AddParameterWithValue("@new_mail_registry_id", DbType.Guid, DbValue(newInfo.MailRegistryId));
+                    cmd.AddParameterWithValue("@transaction_id", DbType.Guid, DbValue(newInfo.TransactionId));
+                    cmd.AddParameterWithValue("@old_mail_id", DbType.Guid, oldId);
                     cmd.ExecuteNonQuery();
                 }
             }
@@ -171,13 +172,13 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     cmd.Transaction = tr;
                     if (info.ReplyId.HasValue)
                     {
-                        AddParameterWithValue(cmd, "@reply_id", DbType.Guid, info.ReplyId);
+                        cmd.AddParameterWithValue("@reply_id", DbType.Guid, info.ReplyId);
                     }
                     else
                     {
-                        AddParameterWithValue(cmd, "@reply_id", DbType.Guid, DBNull.Value);
+                        cmd.AddParameterWithValue("@reply_id", DbType.Guid, DBNull.Value);
                     }
-                    AddParameterWithValue(cmd, "@mail_id", DbType.Guid, info.Id);
+                    cmd.AddParameterWithValue("@mail_id", DbType.Guid, info.Id);
                     cmd.ExecuteNonQuery();
                 }
             }

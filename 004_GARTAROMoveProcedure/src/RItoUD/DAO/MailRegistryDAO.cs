@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Text;
 using GARTARO.MoveProcedure.Models;
+using GARTARO.DBHelpers;
 using static GARTARO.DBHelpers.DBCommandsHelper;
 
 namespace GARTARO.MoveProcedure.RItoUD.DAO
@@ -63,7 +64,7 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     {
                         cmd.Transaction = tr;
                     }
-                    AddParameterWithValue(cmd, "@manproc_id", DbType.Guid, manProcId);
+                    cmd.AddParameterWithValue("@manproc_id", DbType.Guid, manProcId);
                     using (var reader = cmd.ExecuteReader())
                     {
                         while (reader.Read())
@@ -108,12 +109,12 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                 {
                     cmd.CommandText = sb.ToString();
                     cmd.Transaction = tr;
-                    AddParameterWithValue(cmd, "@new_registry_id", DbType.Guid, newInfo.Id);
+                    cmd.AddParameterWithValue("@new_registry_id", DbType.Guid, newInfo.Id);
                     // A null TransactionId or AuthorId becomes a database NULL.
-                    AddParameterWithValue(cmd, "@new_transaction_id", DbType.Guid, DbValue(newInfo.TransactionId));
-                    AddParameterWithValue(cmd, "@new_manproc_id", DbType.Guid, newInfo.ManProcId);
-                    AddParameterWithValue(cmd, "@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
-                    AddParameterWithValue(cmd, "@old_registry_id", DbType.Guid, oldMailRegistryId);
+                    cmd.AddParameterWithValue("@new_transaction_id", DbType.Guid, DbValue(newInfo.TransactionId));
+                    cmd.AddParameterWithValue("@new_manproc_id", DbType.Guid, newInfo.ManProcId);
+                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
+                    cmd.AddParameterWithValue("@old_registry_id", DbType.Guid, oldMailRegistryId);
                     cmd.ExecuteNonQuery();
                 }
             }

@@ -1,6 +1,7 @@
 using System;
 using System.Data;
 using System.Text;
+using GARTARO.DBHelpers;
 using static GARTARO.DBHelpers.DBCommandsHelper;
 
 namespace GARTARO.MoveProcedure.RItoUD.DAO
@@ -23,7 +24,7 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
             var sb = new StringBuilder();
             // COUNT(*) returns a 64-bit value in PostgreSQL, so it is cast to int4 to match
             // ExecuteScalar<int>. Only Access and PostgreSQL are handled here.
-            if (IsMSAccess(_conn))
+            if (_conn.IsMSAccess())
             {
                 sb.Append("SELECT COUNT(*) FROM ManagerDeptor ");
             }
@@ -38,8 +39,8 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                 {
                     cmd.CommandText = sb.ToString();
                     cmd.Transaction = tr;
-                    AddParameterWithValue(cmd, "@deptor_id", DbType.Guid, deptorId);
-                    AddParameterWithValue(cmd, "@manager_id", DbType.Guid, managerId);
+                    cmd.AddParameterWithValue("@deptor_id", DbType.Guid, deptorId);
+                    cmd.AddParameterWithValue("@manager_id", DbType.Guid, managerId);
                     // True when at least one link row exists; duplicate rows still count as
                     // existing.
                     return ExecuteScalar<int>(cmd) > 0;
@@ -66,8 +67,8 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                 {
                     cmd.CommandText = sb.ToString();
                     cmd.Transaction = tr;
-                    AddParameterWithValue(cmd, "@manager_id", DbType.Guid, managerId);
-                    AddParameterWithValue(cmd, "@deptor_id", DbType.Guid, deptorId);
+                    cmd.AddParameterWithValue("@manager_id", DbType.Guid, managerId);
+                    cmd.AddParameterWithValue("@deptor_id", DbType.Guid, deptorId);
                     cmd.ExecuteNonQuery();
                 }
             }

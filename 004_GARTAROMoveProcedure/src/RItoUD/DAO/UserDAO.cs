@@ -1,6 +1,5 @@
 using GARTARO.DBHelpers;
 using GARTARO.MoveProcedure.RItoUD.Models;
-using GARTARO.MoveProcedure.RItoUD.UIDto;
 using log4net;
 using System;
 using System.Data;
