@@ -275,3 +275,41 @@ CREATE TABLE ItemListCreditorClaim (
     claim_id uuid REFERENCES CreditorClaim (claim_id),
     PRIMARY KEY (item_id, claim_id)
 );
+
+-- ===== Debtor's family (GARTARO.Debtor.Main DebtorFamilyDAO) ===============================
+-- Spouses, children, other dependents and heirs of a debtor-citizen. relationship: -2 unknown heir,
+-- -1 unknown dependent, 0 none, 1 child, 2 spouse; certificates are JSON keyed by certificate kind.
+CREATE TABLE debtors_family (
+    id                      uuid PRIMARY KEY,
+    debtor_id               uuid NOT NULL,
+    contact_id              uuid,
+    lastname                varchar(50),
+    firstname               varchar(50),
+    middlename              varchar(50),
+    sex                     boolean NOT NULL DEFAULT false,
+    inn                     varchar(12),
+    snils                   varchar(14),
+    post_index              varchar(6),
+    region                  varchar(255),
+    region_id               smallint,
+    city                    varchar(100),
+    a_address               varchar(255),
+    birth_date              timestamp,
+    birth_place             varchar(255),
+    passport_serial         varchar(4),
+    passport_number         varchar(6),
+    passport_given_by       varchar(255),
+    passport_given_code     varchar(7),
+    passport_given_date     timestamp,
+    certificates_json       text,
+    marriage_contracts_json text,
+    previous_data_json      text,
+    relationship            smallint NOT NULL DEFAULT 0,
+    is_dependent            boolean NOT NULL DEFAULT false,
+    is_heir                 boolean NOT NULL DEFAULT false,
+    living_wage_type        smallint,
+    no_pay_reason           varchar(255),
+    reach_age_notify        smallint,
+    request_foundation_type smallint,
+    request_foundation_date timestamp
+);

@@ -49,7 +49,7 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
                 {
                     Id = Guid.NewGuid(),
                     DebtorId = _debtorId,
-                    Relationship = RelationshipType.Dependent
+                    Relationship = RelationshipType.UnknownDependent
                 };
             }
             // Working on a clone keeps fields the form does not carry, such as the SMS consent
@@ -96,8 +96,8 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
 
             // Only a birth certificate or a NoData certificate is kept for a dependent; any other
             // type clears both entries below.
-            if (dependent.Certificate != null && (dependent.Certificate.CertificateType == OBVEVO.Domain.PassportDocument.CertificateType.BirthCertificate ||
-                dependent.Certificate.CertificateType == OBVEVO.Domain.PassportDocument.CertificateType.NoData))
+            if (dependent.Certificate != null && (dependent.Certificate.CertificateType == OBVEVO.Domain.PassportDocument.CertificateType.Birth ||
+                dependent.Certificate.CertificateType == OBVEVO.Domain.PassportDocument.CertificateType.None))
             {
                 var cert = dependent.Certificate;
                 OBVEVO.Domain.PassportDocument.CertificateInfo oldCert = null;
@@ -126,11 +126,11 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
             }
             else
             {
-                if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.BirthCertificate))
-                    debtorFamilyModel.Certificates.Remove(OBVEVO.Domain.PassportDocument.CertificateType.BirthCertificate);
+                if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.Birth))
+                    debtorFamilyModel.Certificates.Remove(OBVEVO.Domain.PassportDocument.CertificateType.Birth);
 
-                if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.NoData))
-                    debtorFamilyModel.Certificates.Remove(OBVEVO.Domain.PassportDocument.CertificateType.NoData);
+                if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.None))
+                    debtorFamilyModel.Certificates.Remove(OBVEVO.Domain.PassportDocument.CertificateType.None);
             }
 
             debtorFamilyModel.Relationship = dependent.Relationship;
@@ -189,10 +189,10 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
             dependent.Address.Street = debtorFamilyModel.AAddress;
             dependent.Relationship = debtorFamilyModel.Relationship;
             // A birth certificate takes precedence over a NoData one when both are stored.
-            if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.BirthCertificate))
-                dependent.Certificate = debtorFamilyModel.Certificates[OBVEVO.Domain.PassportDocument.CertificateType.BirthCertificate];
-            else if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.NoData))
-                dependent.Certificate = debtorFamilyModel.Certificates[OBVEVO.Domain.PassportDocument.CertificateType.NoData];
+            if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.Birth))
+                dependent.Certificate = debtorFamilyModel.Certificates[OBVEVO.Domain.PassportDocument.CertificateType.Birth];
+            else if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.None))
+                dependent.Certificate = debtorFamilyModel.Certificates[OBVEVO.Domain.PassportDocument.CertificateType.None];
             // A request-foundation object is always created, even if the stored record has none.
             dependent.RequestFoundation = new OBVEVO.Domain.DebtorFamily.RequestFoundationInfo();
             dependent.RequestFoundation.FoundationType = debtorFamilyModel.RequestFoundation?.FoundationType;

@@ -54,9 +54,9 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
             debtorHeir.Certificate = new HeirCert();
             // Only the HeirContract certificate is exported; other certificate types are not
             // included in heir data.
-            if (debtorFamilyModel.Certificates != null && debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.HeirContract))
+            if (debtorFamilyModel.Certificates != null && debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.Legacy))
             {
-                var cert = debtorFamilyModel.Certificates[OBVEVO.Domain.PassportDocument.CertificateType.HeirContract];
+                var cert = debtorFamilyModel.Certificates[OBVEVO.Domain.PassportDocument.CertificateType.Legacy];
                 debtorHeir.Certificate.Series = cert.Serial;
                 debtorHeir.Certificate.Num = cert.Number;
                 debtorHeir.Certificate.GivenDate = ToDateString(cert.Date, "dd.MM.yyyy") ?? string.Empty;
@@ -97,7 +97,7 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
             {
                 // A fresh heir record is created when none is given; its generated Id is replaced
                 // by the parsed one below.
-                old = new DebtorFamilyModel { Id = Guid.NewGuid(), DebtorId = _debtorId, IsHeir = true, Relationship = RelationshipType.Heir };
+                old = new DebtorFamilyModel { Id = Guid.NewGuid(), DebtorId = _debtorId, IsHeir = true, Relationship = RelationshipType.UnknownHeir };
             }
             var debtorFamilyModel = old.Clone();
             debtorFamilyModel.Id = id;
@@ -139,11 +139,11 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
                     OBVEVO.Domain.PassportDocument.CertificateInfo docCert = null;
                     // This assumes Certificates is not null; the removal branches below check for
                     // null.
-                    debtorFamilyModel.Certificates.TryGetValue(OBVEVO.Domain.PassportDocument.CertificateType.HeirContract, out docCert);
+                    debtorFamilyModel.Certificates.TryGetValue(OBVEVO.Domain.PassportDocument.CertificateType.Legacy, out docCert);
                     if (docCert == null)
                     {
-                        docCert = new OBVEVO.Domain.PassportDocument.CertificateInfo(OBVEVO.Domain.PassportDocument.CertificateType.HeirContract);
-                        debtorFamilyModel.Certificates.Add(OBVEVO.Domain.PassportDocument.CertificateType.HeirContract, docCert);
+                        docCert = new OBVEVO.Domain.PassportDocument.CertificateInfo(OBVEVO.Domain.PassportDocument.CertificateType.Legacy);
+                        debtorFamilyModel.Certificates.Add(OBVEVO.Domain.PassportDocument.CertificateType.Legacy, docCert);
                     }
                     docCert.Serial = cert.Series;
                     docCert.Number = cert.Num;
@@ -153,9 +153,9 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
                 {
                     if (debtorFamilyModel.Certificates != null)
                     {
-                        if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.HeirContract))
+                        if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.Legacy))
                         {
-                            debtorFamilyModel.Certificates.Remove(OBVEVO.Domain.PassportDocument.CertificateType.HeirContract);
+                            debtorFamilyModel.Certificates.Remove(OBVEVO.Domain.PassportDocument.CertificateType.Legacy);
                         }
                     }
                 }
@@ -164,9 +164,9 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
             {
                 if (debtorFamilyModel.Certificates != null)
                 {
-                    if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.HeirContract))
+                    if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.Legacy))
                     {
-                        debtorFamilyModel.Certificates.Remove(OBVEVO.Domain.PassportDocument.CertificateType.HeirContract);
+                        debtorFamilyModel.Certificates.Remove(OBVEVO.Domain.PassportDocument.CertificateType.Legacy);
                     }
                 }
             }
@@ -175,8 +175,8 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
             debtorFamilyModel.IsHeir = true;
             // An heir whose relationship is unknown gets the Heir relationship, while an existing
             // specific relationship is kept.
-            if (debtorFamilyModel.Relationship == RelationshipType.LackOfData)
-                debtorFamilyModel.Relationship = RelationshipType.Heir;
+            if (debtorFamilyModel.Relationship == RelationshipType.None)
+                debtorFamilyModel.Relationship = RelationshipType.UnknownHeir;
             return debtorFamilyModel;
         }
 

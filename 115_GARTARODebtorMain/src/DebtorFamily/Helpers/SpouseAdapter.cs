@@ -104,7 +104,7 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
                 // An existing certificate object is reused so it keeps its identity in the
                 // dictionary. A missing block on the form removes that certificate type, so the
                 // form is the full list of certificates.
-                CertificateInfo cert = GetExistCertificateOrNew(result.Certificates, CertificateType.MarriageCert);
+                CertificateInfo cert = GetExistCertificateOrNew(result.Certificates, CertificateType.Marriage);
                 cert.Serial = spouse.MarriageCert.Serial;
                 cert.Number = spouse.MarriageCert.Number;
                 cert.Name = spouse.MarriageCert.Name;
@@ -115,14 +115,14 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
                 AddCertificateIfNotExist(result.Certificates, cert);
 
             }
-            else if (result.Certificates.ContainsKey(CertificateType.MarriageCert))
+            else if (result.Certificates.ContainsKey(CertificateType.Marriage))
             {
-                result.Certificates.Remove(CertificateType.MarriageCert);
+                result.Certificates.Remove(CertificateType.Marriage);
             }
 
             if (spouse.DivorceCert != null)
             {
-                CertificateInfo cert = GetExistCertificateOrNew(result.Certificates, CertificateType.DivorceCert);
+                CertificateInfo cert = GetExistCertificateOrNew(result.Certificates, CertificateType.Divorce);
                 cert.Serial = spouse.DivorceCert.Serial;
                 cert.Number = spouse.DivorceCert.Number;
                 cert.Name = spouse.DivorceCert.Name;
@@ -132,9 +132,9 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
 
                 AddCertificateIfNotExist(result.Certificates, cert);
             }
-            else if (result.Certificates.ContainsKey(CertificateType.DivorceCert))
+            else if (result.Certificates.ContainsKey(CertificateType.Divorce))
             {
-                result.Certificates.Remove(CertificateType.DivorceCert);
+                result.Certificates.Remove(CertificateType.Divorce);
             }
 
             // The record can hold many contracts, but the form carries at most one. Any saved
@@ -161,7 +161,7 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
 
             if (spouse.DeathDataEntry != null)
             {
-                CertificateInfo certificate = GetExistCertificateOrNew(result.Certificates, CertificateType.DeathCert);
+                CertificateInfo certificate = GetExistCertificateOrNew(result.Certificates, CertificateType.DeathSpouse);
                 certificate.Date = spouse.DeathDataEntry.DeathDate;
                 certificate.Name = spouse.DeathDataEntry.Document;
                 certificate.Serial = spouse.DeathDataEntry.Series;
@@ -171,9 +171,9 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
 
                 AddCertificateIfNotExist(result.Certificates, certificate);
             }
-            else if (result.Certificates.ContainsKey(CertificateType.DeathCert))
+            else if (result.Certificates.ContainsKey(CertificateType.DeathSpouse))
             {
-                result.Certificates.Remove(CertificateType.DeathCert);
+                result.Certificates.Remove(CertificateType.DeathSpouse);
             }
 
             // Set last, so a new record is also marked as a spouse.
@@ -200,10 +200,10 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
 
             spouse.PreviousFio = MapToSpousePreviousFioList(debtorFamilyModel.PreviousData);
 
-            if (debtorFamilyModel.Certificates.ContainsKey(CertificateType.MarriageCert))
+            if (debtorFamilyModel.Certificates.ContainsKey(CertificateType.Marriage))
             {
-                CertificateInfo cert = debtorFamilyModel.Certificates[CertificateType.MarriageCert];
-                spouse.MarriageCert = new CertificateInfo(CertificateType.MarriageCert);
+                CertificateInfo cert = debtorFamilyModel.Certificates[CertificateType.Marriage];
+                spouse.MarriageCert = new CertificateInfo(CertificateType.Marriage);
                 spouse.MarriageCert.Serial = cert.Serial;
                 spouse.MarriageCert.Number = cert.Number;
                 spouse.MarriageCert.GivenBy = cert.GivenBy;
@@ -212,10 +212,10 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
                 spouse.MarriageCert.DocFilePath = cert.DocFilePath;
             }
 
-            if (debtorFamilyModel.Certificates.ContainsKey(CertificateType.DivorceCert))
+            if (debtorFamilyModel.Certificates.ContainsKey(CertificateType.Divorce))
             {
-                CertificateInfo cert = debtorFamilyModel.Certificates[CertificateType.DivorceCert];
-                spouse.DivorceCert = new CertificateInfo(CertificateType.DivorceCert);
+                CertificateInfo cert = debtorFamilyModel.Certificates[CertificateType.Divorce];
+                spouse.DivorceCert = new CertificateInfo(CertificateType.Divorce);
                 spouse.DivorceCert.Serial = cert.Serial;
                 spouse.DivorceCert.Number = cert.Number;
                 spouse.DivorceCert.GivenBy = cert.GivenBy;
@@ -260,9 +260,9 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
             spouse.Address.AAddress = debtorFamilyModel.AAddress;
             spouse.ID = debtorFamilyModel.Id.ToString();
 
-            if (debtorFamilyModel.Certificates.ContainsKey(CertificateType.DeathCert))
+            if (debtorFamilyModel.Certificates.ContainsKey(CertificateType.DeathSpouse))
             {
-                CertificateInfo cert = debtorFamilyModel.Certificates[CertificateType.DeathCert];
+                CertificateInfo cert = debtorFamilyModel.Certificates[CertificateType.DeathSpouse];
                 spouse.DeathDataEntry = new SpouseDeathDataEntryModel();
                 spouse.DeathDataEntry.Series = cert.Serial;
                 spouse.DeathDataEntry.Number = cert.Number;
