@@ -15,7 +15,7 @@ using Xceed.Grid.Editors;
 
 namespace Xceed.Grid
 {
-    public class GridControl : Control, ISupportInitialize
+    public partial class GridControl : Control, ISupportInitialize
     {
         /// <summary>A row placed by the layout, in content coordinates.</summary>
         private sealed class Placed
@@ -323,7 +323,12 @@ namespace Xceed.Grid
             }
         }
 
-        public Column CurrentColumn => currentCell?.ParentColumn;
+        /// <summary>The current cell's column; setting it moves the current cell to that column of the current row.</summary>
+        public Column CurrentColumn
+        {
+            get => currentCell?.ParentColumn;
+            set => CurrentCell = (currentRow as CellRow)?.Cells[value];
+        }
 
         /// <summary>The first row shown at the top of the scrolled part; setting it scrolls there.</summary>
         public Row FirstVisibleRow

@@ -153,7 +153,7 @@ Partial Public Class ActionDocumentForm
                 Return Nothing
             Else
                 ' Non-outgoing types end here with no record and no message.
-                If mailType = DBCommon.MailTypeEnum.Исходящее Then
+                If mailType = DBCommon.MailTypeEnum.MailOut Then
                     ' The selected document's id is passed as the template id and compared with
                     ' template GUIDs in CreateMailOutRecord. With eEfrsbSetting the user must
                     ' confirm the record in MailOutForm.
@@ -176,10 +176,10 @@ Partial Public Class ActionDocumentForm
         Dim selectedDoc As DocumentDS.DocumentRow = GetSelectedDocument
         If selectedDoc IsNot Nothing Then
             If selectedDoc.Ismail_typeNull Then
-                mailType = DBCommon.MailTypeEnum.Исходящее
+                mailType = DBCommon.MailTypeEnum.MailOut
             Else
                 mailType = CInt(selectedDoc.mail_type)
-                If mailType = DBCommon.MailTypeEnum.Неопределено Then mailType = DBCommon.MailTypeEnum.Исходящее
+                If mailType = DBCommon.MailTypeEnum.Undefined Then mailType = DBCommon.MailTypeEnum.MailOut
             End If
 
             Return
@@ -284,7 +284,7 @@ Partial Public Class ActionDocumentForm
 
         ' Only for the two court-application procedure types: if filtered parameters exist and the
         ' next session date is empty, the user is asked for it.
-        If _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyApplicationCourts)) OrElse _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ApplicationCourtsForInsolvent)) Then
+        If _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) OrElse _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
             If HasFilteredProps AndAlso ProcedureCache.ManagerProcedure(0).Isnext_session_dateNull Then
                 Dim nextSessionWindow As New FormEntryData(ProcedureCache.ManagerProcedure(0).procedure_start, ProcedureCache.ManagerProcedure(0).manproc_id)
                 nextSessionWindow.ShowDialog()

@@ -348,14 +348,14 @@ Partial Public Class ManagerProcedureForm
         ' commitment is set only for the listed parent procedure types. Any other parent, or no
         ' parent, leaves it unset.
         If Not managerProc.Isparent_idNull Then
-            If (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Bankruptcy) OrElse managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProceedingReneval)) Then
+            If (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) OrElse managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) Then
                 cr_row.commitment = "Вознаграждение конкурсного управляющего"
-            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Monitoring)) Then
+            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) Then
                 cr_row.commitment = "Вознаграждение временного управляющего"
-            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProtectiveMeasures) OrElse
-                        managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProtectiveRenewal)) Then
+            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                        managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
                 cr_row.commitment = "Вознаграждение финансового управляющего"
-            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRecovery)) Then
+            ElseIf (managerProc.parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
                 cr_row.commitment = "Вознаграждение внешнего управляющего"
             End If
         End If
@@ -369,9 +369,9 @@ Partial Public Class ManagerProcedureForm
         End If
         ' The reason wording follows the foundation document type. When neither type matches,
         ' reason stays unset.
-        If _generalTab.BeginFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.Definition OrElse _generalTab.ManagerAssingFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.Definition Then
+        If _generalTab.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition OrElse _generalTab.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition Then
             cr_row.reason = "Определение " & nameManager & " по делу № " & CStr(manager_team.verdict_id) & " от " & cr_row.claim_date
-        ElseIf _generalTab.ManagerAssingFoundation.FoundationType = DBCommon.DocumentOnInproductionProcedure.Decision Then
+        ElseIf _generalTab.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Solution Then
             cr_row.reason = "Решение " & nameManager & " по делу № " & CStr(manager_team.verdict_id) & " от " & cr_row.claim_date
         End If
 

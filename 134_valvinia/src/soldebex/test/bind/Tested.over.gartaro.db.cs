@@ -1,11 +1,11 @@
 using valvinia.db;
 using valvinia.mod.bind_gartaro;
 using valvinia.mod.soldebex.bind_gartaro;
+using IМетоды = valvinia.mod.soldebex.bind_gartaro.IМетоды;
 using System;
 using System.Data;
 using System.Linq;
 using System.Runtime.Remoting.Lifetime;
-using 计算 = valvinia.мат.таб.rsks.СуммыСписка;
 
 namespace valvinia.soldebex.test.bind
 {
