@@ -1574,3 +1574,24 @@ CREATE TABLE debtors_family (
     request_foundation_type smallint,
     request_foundation_date timestamp
 );
+
+-- ===== Manager's quarterly reports (GARTARO.MassReport.Data MassReportDAO) ==================
+-- One row per procedure and report period; status holds ReportStatus as its number.
+CREATE TABLE Report (
+    report_id                   serial PRIMARY KEY,
+    manproc_id                  uuid NOT NULL,
+    user_id                     uuid,
+    period_start_date           timestamp,
+    period_end_date             timestamp,
+    status                      text,
+    stored_date                 timestamp,
+    ready_date                  timestamp,
+    approve_date                timestamp,
+    sent_date                   timestamp,
+    creditor_sent_date          timestamp,
+    file_name                   text,
+    has_manager_sign            boolean NOT NULL DEFAULT false,
+    attachments                 text,
+    report_date                 timestamp,
+    is_added_in_background_task boolean NOT NULL DEFAULT false
+);
