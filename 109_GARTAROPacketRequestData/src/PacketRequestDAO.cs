@@ -10,6 +10,7 @@ using GARTARO.PacketRequest.Data.Interfaces;
 using OBVEVO.Domain.Debtor;
 using OBVEVO.Domain.Declension;
 using OBVEVO.Domain.PacketRequest;
+using DebtorInfo = OBVEVO.Domain.PacketRequest.DebtorInfo;
 
 namespace GARTARO.PacketRequest.Data
 {

@@ -100,7 +100,7 @@ namespace GARTARO.PacketRequest.Data
             if (string.IsNullOrEmpty(text)) return text;
             var splitStr = text.Split(new string[] { " " }, StringSplitOptions.RemoveEmptyEntries);
             if (splitStr.Length < 1) return text;
-            splitStr[0] = NameDeclension.Core.DeclensionUtils.GetTextToPadezh(splitStr[0],  OBVEVO.Domain.Declension.Padezh.Родительный);
+            splitStr[0] = NameDeclension.Core.DeclensionUtils.GetTextToPadezh(splitStr[0],  OBVEVO.Domain.Declension.Padezh.Genitive);
             return string.Join(" ", splitStr);
         }
 

@@ -6,6 +6,7 @@ using OBVEVO.Domain.DebtorFamily;
 using OBVEVO.Domain.DebtorFamily.Spouse;
 using OBVEVO.Domain.ManagerProcedure;
 using OBVEVO.Domain.PacketRequest;
+using FoundationInfo = OBVEVO.Domain.PacketRequest.FoundationInfo;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -79,16 +80,16 @@ namespace GARTARO.PacketRequest.Data
             {
                 var uDao = new DebtorFamilyDAO(_conn);
                 var children = uDao.GetDependentsByDebtorId(debtorId);
-                var childs = children.Where(t => t.Relationship == OBVEVO.Domain.DebtorFamily.RelationshipType.Ребенок).Select(child =>
+                var childs = children.Where(t => t.Relationship == OBVEVO.Domain.DebtorFamily.RelationshipType.Child).Select(child =>
                 {
                     var childFullNames = child.Lastname.Trim();
                     if (!string.IsNullOrWhiteSpace(child.Firstname)) childFullNames += $" {child.Firstname.Trim()}";
                     if (!string.IsNullOrWhiteSpace(child.Middlename)) childFullNames += $" {child.Middlename.Trim()}";
 
                     OBVEVO.Domain.PassportDocument.CertificateInfo selectedCert = null;
-                    child.Certificates.TryGetValue(OBVEVO.Domain.PassportDocument.CertificateType.СвидетельствоОРожденииДокумент, out selectedCert);
+                    child.Certificates.TryGetValue(OBVEVO.Domain.PassportDocument.CertificateType.Birth, out selectedCert);
                     if(selectedCert == null)
-                        child.Certificates.TryGetValue(OBVEVO.Domain.PassportDocument.CertificateType.СправкаОРожденииДокумент, out selectedCert);
+                        child.Certificates.TryGetValue(OBVEVO.Domain.PassportDocument.CertificateType.Adoption, out selectedCert);
 
                     return new ChildInfo
                     {
@@ -108,7 +109,7 @@ namespace GARTARO.PacketRequest.Data
                             дом=string.Empty,
                         },
                         Relationship = child.Relationship,
-                        CertificateInfo = selectedCert??new OBVEVO.Domain.PassportDocument.CertificateInfo(OBVEVO.Domain.PassportDocument.CertificateType.НеУказан),
+                        CertificateInfo = selectedCert??new OBVEVO.Domain.PassportDocument.CertificateInfo(OBVEVO.Domain.PassportDocument.CertificateType.None),
                         RequestFoundationInfo = new FoundationInfo
                         {
                             FoundationType = child.RequestFoundation.FoundationType ?? OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention,

@@ -26,7 +26,7 @@ namespace GARTARO.DBHelpers
         /// <summary> Получить значение, если объекта является null, то присваиваем ему DBNull. </summary>
         /// <param name="value"> Значение. </param>
         /// <returns> Объект. </returns>
-        public static object DbValue(object value)
+        public static object DbValue(this object value)
         {
             // Null and empty strings both become DBNull. A string of only spaces is kept as it is.
             if (value == null)

@@ -1,6 +1,7 @@
 using System;
 using OBVEVO.Domain.Debtor;
 using OBVEVO.Domain.PacketRequest;
+using DebtorInfo = OBVEVO.Domain.PacketRequest.DebtorInfo;
 
 namespace GARTARO.PacketRequest.Data.DBModel
 {
