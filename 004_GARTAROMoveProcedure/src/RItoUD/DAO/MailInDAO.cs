@@ -140,8 +140,8 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     cmd.AddParameterWithValue("@new_manproc_id", DbType.Guid, newInfo.ManProcId);
                     // A null AuthorId or ClaimId is sent through DbValue so the column receives a
                     // database NULL.
-                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
-                    cmd.AddParameterWithValue("@new_claim_id", DbType.Guid, DbValue(newInfo.ClaimId));
+                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DBCommandsHelper.DbValue(newInfo.AuthorId));
+                    cmd.AddParameterWithValue("@new_claim_id", DbType.Guid, DBCommandsHelper.DbValue(newInfo.ClaimId));
                     cmd.AddParameterWithValue("@old_mail_id", DbType.Guid, oldId);
                     cmd.ExecuteNonQuery();
                 }

@@ -119,7 +119,7 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     cmd.Transaction = tr;
                     cmd.AddParameterWithValue("@new_mail_id", DbType.Guid, newInfo.Id);
                     cmd.AddParameterWithValue("@new_manproc_id", DbType.Guid, newInfo.ManProcId);
-                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
+                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DBCommandsHelper.DbValue(newInfo.AuthorId));
                     cmd.AddParameterWithValue("@old_mail_id", DbType.Guid, oldMailId);
                     cmd.ExecuteNonQuery();
                 }

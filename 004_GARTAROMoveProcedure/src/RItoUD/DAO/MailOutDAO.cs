@@ -139,11 +139,11 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     cmd.Transaction = tr;
                     cmd.AddParameterWithValue("@new_mail_id", DbType.Guid, newInfo.Id);
                     cmd.AddParameterWithValue("@new_manproc_id", DbType.Guid, newInfo.ManProcId);
-                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
+                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DBCommandsHelper.DbValue(newInfo.AuthorId));
                     // A null registry or transaction in newInfo is written as database NULL
                     // through DbValue.
-                    cmd.AddParameterWithValue("@new_mail_registry_id", DbType.Guid, DbValue(newInfo.MailRegistryId));
-                    cmd.AddParameterWithValue("@transaction_id", DbType.Guid, DbValue(newInfo.TransactionId));
+                    cmd.AddParameterWithValue("@new_mail_registry_id", DbType.Guid, DBCommandsHelper.DbValue(newInfo.MailRegistryId));
+                    cmd.AddParameterWithValue("@transaction_id", DbType.Guid, DBCommandsHelper.DbValue(newInfo.TransactionId));
                     cmd.AddParameterWithValue("@old_mail_id", DbType.Guid, oldId);
                     cmd.ExecuteNonQuery();
                 }

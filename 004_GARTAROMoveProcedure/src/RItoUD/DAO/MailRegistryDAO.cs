@@ -111,9 +111,9 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                     cmd.Transaction = tr;
                     cmd.AddParameterWithValue("@new_registry_id", DbType.Guid, newInfo.Id);
                     // A null TransactionId or AuthorId becomes a database NULL.
-                    cmd.AddParameterWithValue("@new_transaction_id", DbType.Guid, DbValue(newInfo.TransactionId));
+                    cmd.AddParameterWithValue("@new_transaction_id", DbType.Guid, DBCommandsHelper.DbValue(newInfo.TransactionId));
                     cmd.AddParameterWithValue("@new_manproc_id", DbType.Guid, newInfo.ManProcId);
-                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DbValue(newInfo.AuthorId));
+                    cmd.AddParameterWithValue("@new_author_id", DbType.Guid, DBCommandsHelper.DbValue(newInfo.AuthorId));
                     cmd.AddParameterWithValue("@old_registry_id", DbType.Guid, oldMailRegistryId);
                     cmd.ExecuteNonQuery();
                 }
