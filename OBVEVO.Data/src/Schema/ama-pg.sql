@@ -140,7 +140,7 @@ CREATE TABLE AccountTransaction (
     is_outcome_on_procedure boolean,
     merge_id uuid,
     notes text,
-    outcome_is_confirmed boolean,
+    outcome_is_confirmed boolean DEFAULT false,
     payer text,
     payer_inn text,
     payment_basing text,
@@ -297,16 +297,14 @@ CREATE TABLE Assembly (
 );
 CREATE TABLE AssemblyRepresentative (
     address text,
-    creditor_contact_id uuid,
     custom_status text,
-    debtor_id uuid,
     document text,
     manproc_id uuid,
     name text,
     party_name text,
     passport text,
     repr_id uuid NOT NULL,
-    status integer,
+    status integer DEFAULT 0,
     PRIMARY KEY (repr_id)
 );
 
@@ -409,19 +407,19 @@ CREATE TABLE CreditorClaim (
     building_id uuid,
     building_info text,
     building_premise_info text,
-    building_rest numeric,
-    building_sum numeric,
-    canvote boolean,
+    building_rest numeric DEFAULT 0,
+    building_sum numeric DEFAULT 0,
+    canvote boolean DEFAULT true,
     casebook_doc_id uuid,
     claim text,
     claim_date timestamp,
     claim_group_id uuid,
     claim_guid text,
-    claim_is_note_vote boolean,
+    claim_is_note_vote boolean DEFAULT false,
     claim_kdl_id uuid,
     claim_no integer,
     claim_ref_id uuid,
-    claim_sum numeric,
+    claim_sum numeric DEFAULT 0,
     comment text,
     commitment text,
     commitment_id uuid,
@@ -442,11 +440,11 @@ CREATE TABLE CreditorClaim (
     dont_take_in_mass_repayment boolean,
     exclude_date timestamp,
     exclude_reason text,
-    include boolean,
-    is_archive boolean,
+    include boolean DEFAULT true,
+    is_archive boolean DEFAULT false,
     is_claim_statement boolean,
     is_denied boolean,
-    is_mortgaged_property boolean,
+    is_mortgaged_property boolean DEFAULT false,
     man_proc_team_id uuid,
     manproc_id uuid,
     next_id uuid,
@@ -487,7 +485,7 @@ CREATE TABLE CreditorClaimHistory (
     percent numeric,
     reg_date timestamp,
     root_id uuid,
-    sum_paid numeric,
+    sum_paid numeric DEFAULT 0,
     sum_rest numeric,
     PRIMARY KEY (hist_id)
 );
@@ -629,7 +627,7 @@ CREATE TABLE DataExchangeLog (
 CREATE TABLE Commitment (
     commitment_id uuid NOT NULL,
     commitment_name text,
-    non_voting boolean,
+    non_voting boolean DEFAULT false,
     PRIMARY KEY (commitment_id)
 );
 CREATE TABLE DebtorBankCard (
@@ -1057,31 +1055,31 @@ CREATE TABLE FinanalizData (
 CREATE TABLE ItemGroup (
     g_id uuid,
     group_id uuid NOT NULL,
-    group_type integer,
+    group_type integer DEFAULT 0,
     id uuid,
-    is_personal_property_group boolean,
-    iscustom boolean,
-    kind integer,
+    is_personal_property_group boolean DEFAULT false,
+    iscustom boolean DEFAULT false,
+    kind integer DEFAULT 0,
     manproc_id uuid,
     name text,
     parent_group_id uuid,
     report_order_by integer,
-    showall boolean,
+    showall boolean DEFAULT false,
     PRIMARY KEY (group_id)
 );
 CREATE TABLE ItemList (
     date_sold timestamp,
     group_id uuid NOT NULL,
-    has_pinned_file boolean,
+    has_pinned_file boolean DEFAULT false,
     inventory_report text,
     is_canceled boolean,
-    is_personal boolean,
-    is_write_off boolean,
-    item_deposit boolean,
-    item_exclude boolean,
+    is_personal boolean DEFAULT false,
+    is_write_off boolean DEFAULT false,
+    item_deposit boolean DEFAULT false,
+    item_exclude boolean DEFAULT false,
     item_id uuid NOT NULL,
     item_number integer,
-    item_sold boolean,
+    item_sold boolean DEFAULT false,
     item_sum double precision,
     json text,
     manproc_id uuid NOT NULL,
@@ -1094,7 +1092,7 @@ CREATE TABLE ItemList (
     report_string text,
     sold_contract_number text,
     tag integer,
-    at_balance boolean,
+    at_balance boolean DEFAULT false,
     at_dm_for_bidding boolean,
     author uuid,
     bank uuid,
@@ -1106,12 +1104,12 @@ CREATE TABLE ItemList (
     fedresurs_class_json text,
     g_iscustom boolean,
     g_name text,
-    inventory_number integer,
-    is_available boolean,
-    is_sale_paid boolean,
+    inventory_number text,
+    is_available boolean DEFAULT true,
+    is_sale_paid boolean DEFAULT false,
     made_year integer,
     method_implementation text,
-    owned_by_mortgagee boolean,
+    owned_by_mortgagee boolean DEFAULT false,
     owned_by_price numeric,
     owned_by_reason text,
     quantity double precision,
@@ -1595,3 +1593,32 @@ CREATE TABLE Report (
     report_date                 timestamp,
     is_added_in_background_task boolean NOT NULL DEFAULT false
 );
+
+-- ===== Creditors' claims registry (read by the GARTARO current-claims, meetings and property parts) =====
+-- One registry entry per creditor and queue of a procedure; claims hang under it, payments under
+-- the claims. queue: 1-3 register queues (part 1 secured, 2 unsecured), 4x/50 claims that do not
+-- vote, 10/100 builders' claims, 11-15 current (post-petition) claims of queues 1-5.
+
+-- Kinds of claims (commitment_id of a claim); non_voting kinds give no vote at meetings.
+-- Commitment stands above: its further columns.
+ALTER TABLE Commitment ADD COLUMN IF NOT EXISTS name varchar(255);
+
+-- A claim; a changed claim is a new row (prev_id/next_id, root_id = the first row's claim_id).
+
+-- Payments on a claim; outcome_id is the money transaction that paid it.
+
+-- Money transactions of the procedure, as far as the claim payments read them.
+-- AccountTransaction stands above: its further columns.
+ALTER TABLE AccountTransaction ADD COLUMN IF NOT EXISTS manproc_id uuid;
+
+-- Creditors' representatives at meetings.
+-- AssemblyRepresentative stands above: its further columns.
+ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS debtor_id uuid;
+ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS creditor_contact_id uuid;
+
+-- ===== Estate: item groups and items (personal property of a debtor-citizen: is_personal rows) =====
+
+
+-- Items pledged for claims.
+
+-- ===== Debtor's family (GARTARO.Debtor.Main DebtorFamilyDAO) ========================
