@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Linq;
-using GARTARO.ActionLog.PersonalPropertyCourtActions;
 using GARTARO.PersonalProperty.Core.Controllers;
 using GARTARO.PersonalProperty.Core.Interfaces;
 using GARTARO.PersonalProperty.Data;
@@ -78,7 +77,7 @@ namespace GARTARO.PersonalProperty.Core
                     // The action log is written only after the commit, on the same connection. An
                     // exception here still reaches the catch block, where Rollback runs on a
                     // transaction that is already committed.
-                    PersonalItemActionLogHelper.TrySaveItemInfoInDB(_conn, _userId, ActionType.AddPersonalPropertyItem, personalPropertyItem);
+                    PersonalItemActionLogHelper.TrySaveItemInfoInDB(_conn, _userId, ActionType.CreateRecord, personalPropertyItem);
                 }
                 catch (Exception exc)
                 {
@@ -351,7 +350,7 @@ namespace GARTARO.PersonalProperty.Core
                     }
 
                     transaction.Commit();
-                    PersonalItemActionLogHelper.TrySaveItemInfoInDB(_conn, _userId, ActionType.EditPersonalPropertyItem, item, oldItem);
+                    PersonalItemActionLogHelper.TrySaveItemInfoInDB(_conn, _userId, ActionType.EditRecord, item, oldItem);
                     return true;
                 }
                 catch (Exception exc)
@@ -374,7 +373,7 @@ namespace GARTARO.PersonalProperty.Core
                 // written. A failure while logging therefore leaves the item deleted while the
                 // method reports an error.
                 DeletePersonalPropertyItem(item.ItemId);
-                PersonalItemActionLogHelper.TrySaveItemInfoInDB(_conn, _userId, ActionType.DeletePersonalItem, item);
+                PersonalItemActionLogHelper.TrySaveItemInfoInDB(_conn, _userId, ActionType.DeleteRecord, item);
                 return true;
             }
             catch (Exception exc)

@@ -33,10 +33,10 @@ namespace GARTARO.PersonalProperty.Core.Controllers
 			StringBuilder sb = new StringBuilder();
 			switch (debtorsDebtItem.AccountsReceivableStatus)
 			{
-				case AccountsReceivableStatuses.AccountsReceivableStatusNotRepaid:
+				case AccountsReceivableStatuses.NotPayed:
 					sb.Append("Не погашено");
 					break;
-				case AccountsReceivableStatuses.AccountsReceivableStatusTaken:
+				case AccountsReceivableStatuses.Collected:
 					sb.Append("Взыскано");
 					DateTime recoveryDate;
 					// Text that fails to parse in the current culture is skipped silently, so the
@@ -57,7 +57,7 @@ namespace GARTARO.PersonalProperty.Core.Controllers
 						sb.AppendFormatWithSeparator("Сумма взыскания: {0:#,#0.00} руб.", recoveryAmount);
 					}
 					break;
-				case AccountsReceivableStatuses.AccountsReceivableStatusWrittenOff:
+				case AccountsReceivableStatuses.WrittenOff:
 					sb.Append("Списано");
 					DateTime writeOffDate;
 					if (!string.IsNullOrEmpty(debtorsDebtItem.ObjectSaleDateDogovor) && DateTime.TryParse(debtorsDebtItem.ObjectSaleDateDogovor, out writeOffDate))
@@ -92,7 +92,7 @@ namespace GARTARO.PersonalProperty.Core.Controllers
 						sb.AppendFormatWithSeparator("Сумма продажи: {0:#,#0.00} руб.", saleAmount);
 					}
 					break;
-				case AccountsReceivableStatuses.OwnedByMortgageOwner:
+				case AccountsReceivableStatuses.OwnedByMortgagee:
 					sb.Append("Оставлено за залоговым кредитором");
 					decimal ownedByPrice;
 					if (!string.IsNullOrEmpty(debtorsDebtItem.OwnedByPrice) && decimal.TryParse(debtorsDebtItem.OwnedByPrice, out ownedByPrice))

@@ -54,7 +54,7 @@ namespace GARTARO.PersonalProperty.Core.Controllers
             {
                 // Nothing is written when there is no user. An edit without its previous state is
                 // also skipped, because there would be nothing to compare it against.
-                if (userId == Guid.Empty || actionType == ActionType.Editing && oldPersonalItem == null)
+                if (userId == Guid.Empty || actionType == ActionType.EditRecord && oldPersonalItem == null)
                 {
                     return;
                 }
@@ -72,10 +72,10 @@ namespace GARTARO.PersonalProperty.Core.Controllers
                     ActionLogDBModel actionLogModel = ActionLogController.GetDbModel(personalItem.ManProcId,
                                                             userId,
                                                             GetPersonalPropertyLogActionText(actionType),
-                                                            SectionType.BankruptPersonalPropertyN.GetDatabaseValue(),
+                                                            SectionType.BankruptcyEstate.GetDatabaseValue(),
                                                             description,
                                                             tableName: "ItemList",
-                                                            recordID: personalItem.ItemId);
+                                                            recordId: personalItem.ItemId);
 
                     ActionLogController.CreateNewRecordInDB(conn, actionLogModel);
                 }
@@ -396,7 +396,7 @@ namespace GARTARO.PersonalProperty.Core.Controllers
                 // address when the item is stored by the owner, and the institution and contract
                 // details for any other storage type.
                 description.AppendFormatWithSeparator("Место хранения: {0}", item.GetStorageTypeText());
-                if (item.StorageType == ValueableStorageType.Owner)
+                if (item.StorageType == ValueableStorageType.Address)
                 {
                     // StorageAddress is dereferenced without a null check.
                     if (!string.IsNullOrEmpty(item.StorageAddress.FullAddress))
@@ -1034,7 +1034,7 @@ namespace GARTARO.PersonalProperty.Core.Controllers
                 // the details that belong to the new storage type are compared.
                 if (oldStorage == newStorage)
                 {
-                    if (newItem.StorageType == ValueableStorageType.Owner)
+                    if (newItem.StorageType == ValueableStorageType.Address)
                     {
                         string oldStorageAddress = string.IsNullOrEmpty(oldItem.StorageAddress.FullAddress) ? string.Empty : oldItem.StorageAddress.FullAddress;
                         string newStorageAddress = string.IsNullOrEmpty(newItem.StorageAddress.FullAddress) ? string.Empty : newItem.StorageAddress.FullAddress;
@@ -1066,7 +1066,7 @@ namespace GARTARO.PersonalProperty.Core.Controllers
                     // details are listed as plain entries after the storage kind change.
                     modificationInfo.AppendFormatWithSeparator(FORMAT_CHANGES, "место хранения", oldStorage, newStorage);
 
-                    if (newItem.StorageType == ValueableStorageType.Owner)
+                    if (newItem.StorageType == ValueableStorageType.Address)
                     {
                         if (!string.IsNullOrEmpty(newItem.StorageAddress.FullAddress))
                         {
@@ -1149,7 +1149,7 @@ namespace GARTARO.PersonalProperty.Core.Controllers
                 {
                     switch (newItem.AccountsReceivableStatus)
                     {
-                        case AccountsReceivableStatuses.OnDebtCollection:
+                        case AccountsReceivableStatuses.Collected:
                             {
                                 // ObjectSaleDateDogovor holds the date for several statuses. Its
                                 // label depends on the current status: collection date, write-off
@@ -1172,7 +1172,7 @@ namespace GARTARO.PersonalProperty.Core.Controllers
                                 }
                             }
                             break;
-                        case AccountsReceivableStatuses.WrittenOffAsBad:
+                        case AccountsReceivableStatuses.WrittenOff:
                             {
                                 DateTime.TryParse(oldItem.ObjectSaleDateDogovor, out DateTime oldWriteOffDate);
                                 DateTime.TryParse(newItem.ObjectSaleDateDogovor, out DateTime newWriteOffDate);
@@ -1217,7 +1217,7 @@ namespace GARTARO.PersonalProperty.Core.Controllers
                                 }
                             }
                             break;
-                        case AccountsReceivableStatuses.MortageAmount:
+                        case AccountsReceivableStatuses.OwnedByMortgagee:
                             {
                                 decimal.TryParse(oldItem.OwnedByPrice, out decimal oldOwnedByPrice);
                                 decimal.TryParse(newItem.OwnedByPrice, out decimal newOwnedByPrice);

@@ -42,7 +42,7 @@ namespace GARTARO.PersonalProperty.Core.PersonalPropertyDocTables
 			var deserializeItems = from x in items
 								   select JsonConvert.DeserializeObject<CustomItem>(x.ItemInfo);
 			bool anyWithQuantity = deserializeItems.Any(x => !string.IsNullOrEmpty(x.Quantity));
-			bool anyWithOwnership = deserializeItems.Any(x => x.OwnershipType != PersonalItemOwnershipType.None.GetDescriptionString());
+			bool anyWithOwnership = deserializeItems.Any(x => x.OwnershipType != PersonalItemOwnershipType.EMPTY.GetDescriptionString());
 			report.Append("<table border='1' width='100%' cellpadding='0' cellspacing='0'>");
 			report.Append("<tr>");
 			int tableWidth = 3;
@@ -97,7 +97,7 @@ namespace GARTARO.PersonalProperty.Core.PersonalPropertyDocTables
 
 		private static string GetOwnershipText(CustomItem item)
 		{
-			if (item.OwnershipType == PersonalItemOwnershipType.Shared.GetDescriptionString())
+			if (item.OwnershipType == PersonalItemOwnershipType.JOINT.GetDescriptionString())
 			{
 				if (!string.IsNullOrEmpty(item.OwnershipAmount))
 				{
@@ -105,7 +105,7 @@ namespace GARTARO.PersonalProperty.Core.PersonalPropertyDocTables
 				}
 				return "Совместная";
 			}
-			if (item.OwnershipType == PersonalItemOwnershipType.Equal.GetDescriptionString())
+			if (item.OwnershipType == PersonalItemOwnershipType.SHARE.GetDescriptionString())
 			{
 				if (!string.IsNullOrEmpty(item.OwnershipAmount))
 				{
@@ -113,7 +113,7 @@ namespace GARTARO.PersonalProperty.Core.PersonalPropertyDocTables
 				}
 				return "Долевая";
 			}
-			if (item.OwnershipType == PersonalItemOwnershipType.Individual.GetDescriptionString())
+			if (item.OwnershipType == PersonalItemOwnershipType.INDIVIDUAL.GetDescriptionString())
 			{
 				return "Индивидуальная";
 			}
