@@ -592,6 +592,8 @@ namespace GARTARO.PersonalProperty.Data.DataSet {
                                 this.columnitem_id}, true));
                 this.columnitem_id.AllowDBNull = false;
                 this.columnitem_id.Unique = true;
+                this.columnowned_by_mortgagee.DefaultValue = false;
+                this.columnis_sale_paid.DefaultValue = false;
             }
             
             public ItemListRow NewItemListRow() {
@@ -954,11 +956,11 @@ namespace GARTARO.PersonalProperty.Data.DataSet {
             
             public string method_implementation {
                 get {
-                    try {
-                        return ((string)(this[this.tableItemList.method_implementationColumn]));
+                    if (this.Ismethod_implementationNull()) {
+                        return null;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableItemList.method_implementationColumn]));
                     }
                 }
                 set {
