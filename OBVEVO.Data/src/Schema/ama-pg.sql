@@ -1621,4 +1621,22 @@ ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS creditor_contact_id 
 
 -- Items pledged for claims.
 
--- ===== Debtor's family (GARTARO.Debtor.Main DebtorFamilyDAO) ========================
+-- ===== Creditors' statements of current claims (GARTARO.CreditorRegistry ACAPStatementDAO) ===
+-- review_sent holds ReviewSentStatuses; the EFRSB notice of a statement is an EfrsbDemand row (item_id).
+CREATE TABLE acap_statement (
+    id_statement             uuid PRIMARY KEY,
+    manproc_id               uuid NOT NULL,
+    creditor_name            text,
+    creditor_inn             varchar(12),
+    creditor_ogrn            varchar(15),
+    creditor_is_organization boolean NOT NULL DEFAULT false,
+    receipt_date             timestamp,
+    reason_doc_name          text,
+    reason_doc_number        text,
+    reason_doc_date          timestamp,
+    stated_claim_amount      numeric(19,4),
+    review_sent              smallint NOT NULL DEFAULT 0,
+    date_review_sent         timestamp,
+    datetime_created         timestamp,
+    claim_sum                numeric(19,4) NOT NULL DEFAULT 0
+);
