@@ -1538,6 +1538,65 @@ CREATE TABLE ElrolorMessages (
     message_number text
 );
 
+-- ===== Debtor's family (GARTARO.Debtor.Main DebtorFamilyDAO) ===============================
+-- Spouses, children, other dependents and heirs of a debtor-citizen. relationship: -2 unknown heir,
+-- -1 unknown dependent, 0 none, 1 child, 2 spouse; certificates are JSON keyed by certificate kind.
+CREATE TABLE debtors_family (
+    id                      uuid PRIMARY KEY,
+    debtor_id               uuid NOT NULL,
+    contact_id              uuid,
+    lastname                varchar(50),
+    firstname               varchar(50),
+    middlename              varchar(50),
+    sex                     boolean NOT NULL DEFAULT false,
+    inn                     varchar(12),
+    snils                   varchar(14),
+    post_index              varchar(6),
+    region                  varchar(255),
+    region_id               smallint,
+    city                    varchar(100),
+    a_address               varchar(255),
+    birth_date              timestamp,
+    birth_place             varchar(255),
+    passport_serial         varchar(4),
+    passport_number         varchar(6),
+    passport_given_by       varchar(255),
+    passport_given_code     varchar(7),
+    passport_given_date     timestamp,
+    certificates_json       text,
+    marriage_contracts_json text,
+    previous_data_json      text,
+    relationship            smallint NOT NULL DEFAULT 0,
+    is_dependent            boolean NOT NULL DEFAULT false,
+    is_heir                 boolean NOT NULL DEFAULT false,
+    living_wage_type        smallint,
+    no_pay_reason           varchar(255),
+    reach_age_notify        smallint,
+    request_foundation_type smallint,
+    request_foundation_date timestamp
+);
+
+-- ===== Manager's quarterly reports (GARTARO.MassReport.Data MassReportDAO) ==================
+-- One row per procedure and report period; status holds ReportStatus as its number.
+CREATE TABLE Report (
+    report_id                   serial PRIMARY KEY,
+    manproc_id                  uuid NOT NULL,
+    user_id                     uuid,
+    period_start_date           timestamp,
+    period_end_date             timestamp,
+    status                      text,
+    stored_date                 timestamp,
+    ready_date                  timestamp,
+    approve_date                timestamp,
+    sent_date                   timestamp,
+    creditor_sent_date          timestamp,
+    file_name                   text,
+    has_manager_sign            boolean NOT NULL DEFAULT false,
+    attachments                 text,
+    report_date                 timestamp,
+    is_added_in_background_task boolean NOT NULL DEFAULT false
+);
+
 -- ===== Creditors' claims registry (read by the GARTARO current-claims, meetings and property parts) =====
 -- One registry entry per creditor and queue of a procedure; claims hang under it, payments under
 -- the claims. queue: 1-3 register queues (part 1 secured, 2 unsecured), 4x/50 claims that do not
@@ -1597,3 +1656,23 @@ ALTER TABLE Logs ADD COLUMN table_name text;
 ALTER TABLE Logs ADD COLUMN record_id uuid;
 ALTER TABLE Logs ADD COLUMN document_id uuid;
 ALTER TABLE Logs ADD COLUMN file_path text;
+
+-- ===== Creditors' statements of current claims (GARTARO.CreditorRegistry ACAPStatementDAO) ===
+-- review_sent holds ReviewSentStatuses; the EFRSB notice of a statement is an EfrsbDemand row (item_id).
+CREATE TABLE acap_statement (
+    id_statement             uuid PRIMARY KEY,
+    manproc_id               uuid NOT NULL,
+    creditor_name            text,
+    creditor_inn             varchar(12),
+    creditor_ogrn            varchar(15),
+    creditor_is_organization boolean NOT NULL DEFAULT false,
+    receipt_date             timestamp,
+    reason_doc_name          text,
+    reason_doc_number        text,
+    reason_doc_date          timestamp,
+    stated_claim_amount      numeric(19,4),
+    review_sent              smallint NOT NULL DEFAULT 0,
+    date_review_sent         timestamp,
+    datetime_created         timestamp,
+    claim_sum                numeric(19,4) NOT NULL DEFAULT 0
+);
