@@ -31,7 +31,7 @@ Public Class EfrsbMessagePoster
         End Get
     End Property
 
-    Private ReadOnly Property GetAmaState As ManagerProcedureForms.AmaState
+    Private ReadOnly Property GetAmaState As CreditorClaims.WorkspaceState
         Get
             Return GetController.AMAState
         End Get

@@ -154,7 +154,7 @@ Public Class RegistryImporter
             rowBuilding.manproc_id = _manProcId
             rowBuilding.number = CLng(buildingInfo.BuildingNumberLine)
             rowBuilding.name = buildingInfo.BuildingName
-            rowBuilding.author = AmaState.CurrentManager.Id
+            rowBuilding.author = WorkspaceState.CurrentUser.Id
 
             dsBuilding.Building.AddBuildingRow(rowBuilding)
             BuildingBO.Create(dsBuilding, Nothing)
@@ -237,7 +237,7 @@ Public Class RegistryImporter
                 "Контрагент создан для импорта требований из excel, номер в файле по порядку {" & buildingInfo.Number &
                 "}"
 
-            rowContact.author = AmaState.CurrentManager.Id
+            rowContact.author = WorkspaceState.CurrentUser.Id
 
             ds.Contact.AddContactRow(rowContact)
             ContactBO.Create(ds, Nothing)
@@ -403,7 +403,7 @@ Public Class RegistryImporter
             rowCreditorRegistry.name = itemInfo.CreditorName
             rowCreditorRegistry.address = itemInfo.Address
             rowCreditorRegistry.requisites = itemInfo.BankRequisites
-            rowCreditorRegistry.author = AmaState.CurrentManager.Id
+            rowCreditorRegistry.author = WorkspaceState.CurrentUser.Id
             ' This method only adds the row to dataSet; no save happens here.
             dataSet.CreditorRegistry.AddCreditorRegistryRow(rowCreditorRegistry)
 
@@ -529,7 +529,7 @@ Public Class RegistryImporter
 
             rClaim.comment = sbComment.ToString
 
-            rClaim.author = AmaState.CurrentManager.Id
+            rClaim.author = WorkspaceState.CurrentUser.Id
 
             tDataSet.CreditorClaim.AddCreditorClaimRow(rClaim)
 
@@ -698,7 +698,7 @@ Public Class RegistryImporter
 
             tRowClaim.comment = sbComment.ToString
 
-            tRowClaim.author = AmaState.CurrentManager.Id
+            tRowClaim.author = WorkspaceState.CurrentUser.Id
 
             tDataSet.CreditorClaim.AddCreditorClaimRow(tRowClaim)
 

@@ -70,7 +70,7 @@ Namespace BackgroundTasks
 
         Private ReadOnly recipientMailOutCreator As MailOutCreator
 
-        Private ReadOnly Property CurrentState As AmaState
+        Private ReadOnly Property CurrentState As WorkspaceState
             Get
                 Return CType(AMABaseController.Instance, MainController).AMAState
             End Get
@@ -138,9 +138,9 @@ Namespace BackgroundTasks
                 DeptorBO.GetDeptorName(debtorId, Nothing, Nothing)
             operationType = InProcessOf
 
-            ' A current manager is required. If AmaState.CurrentManager is Nothing, .Value throws
+            ' A current manager is required. If WorkspaceState.CurrentUser is Nothing, .Value throws
             ' and the form is not built.
-            Dim signedManagerId As Guid? = AmaState.CurrentManager?.Id
+            Dim signedManagerId As Guid? = WorkspaceState.CurrentUser?.Id
             packageGenerator = New ManagerDocumentRequestBuilder(
                                                                  Me, manProcId, debtorId,
                                                                  signedManagerId.Value,
@@ -312,7 +312,7 @@ Namespace BackgroundTasks
 
                         ' Throws when no manager is signed in. The exception is caught below and
                         ' shown as an error after the files are already saved.
-                        Dim currentId As Guid = (AmaState.CurrentManager?.Id).Value
+                        Dim currentId As Guid = (WorkspaceState.CurrentUser?.Id).Value
                         Dim currentProcedureDebtorName = $"Пакет_запросов_в_банк_для_{PathHelper2.ReplaceInvalidChars(debtorName, "_"c)}"
                         Dim procedureID = CurrentState.ManProcId
                         LogsController.AddInfoToLogAboutGenerationDocument(procedureID, currentId, currentProcedureDebtorName, Path.GetDirectoryName(pathList.FirstOrDefault()), Guid.Empty,
@@ -797,7 +797,7 @@ Namespace BackgroundTasks
         Public Function GetMajorBanks() As String
             ' The bank list is refreshed only while the support period has not expired. After that
             ' the stored list is served as is.
-            If AmaState.MaxSupportDate >= Date.Now Then
+            If WorkspaceState.MaxSupportDate >= Date.Now Then
                 majorBankService.RefreshMajorBanks()
             End If
             Dim majorBanksJson = JsonConvert.SerializeObject(majorBankService.GetBankInfoForRequest())

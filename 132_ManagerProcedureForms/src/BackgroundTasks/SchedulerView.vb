@@ -51,7 +51,7 @@ Namespace BackgroundTasks
             Logger = log4net.LogManager.GetLogger(GetType(SchedulerView))
             Me.IsShowInstruction = True
         End Sub
-        Private ReadOnly Property AppState As AmaState
+        Private ReadOnly Property AppState As WorkspaceState
             Get
                 Return CType(AMABaseController.Instance, MainController).AMAState
             End Get
@@ -63,11 +63,11 @@ Namespace BackgroundTasks
             If OBVEVO.Common.Common.g_IsProPlus Then
                 m_DS = BO.ManagerProcedureBO.GetAll
             Else
-                m_DS = BO.ManagerProcedureBO.GetByManagerId(AmaState.CurrentManagerId)
+                m_DS = BO.ManagerProcedureBO.GetByManagerId(WorkspaceState.CurrentManagerId)
             End If
             Me.m_work_calendar_manager = New WorkCalendarManager(Settings.Instance.AConnectedFMRoot)
 
-            Me._GoogleCalendarClient = New GoogleCalendarClient(AmaState.CurrentManager.Id)
+            Me._GoogleCalendarClient = New GoogleCalendarClient(WorkspaceState.CurrentUser.Id)
 
             ' Set before Navigate so the page's script can reach these public members as soon as
             ' it loads.
@@ -156,7 +156,7 @@ Namespace BackgroundTasks
             ' listed.
             If OBVEVO.Common.Common.g_IsProPlus Then
                 Dim uep As GARTARO.Data.CS.UserPermission.UserPermissionController = New GARTARO.Data.CS.UserPermission.UserPermissionController(DB.g_Connection)
-                availableProjectGroups = uep.GetAvailableProjectGroup(AmaState.CurrentManager, 3)
+                availableProjectGroups = uep.GetAvailableProjectGroup(WorkspaceState.CurrentUser, 3)
                 availableProcedureIds = uep.GetAvailableProceduresIdByProjectGroupList(availableProjectGroups)
             End If
 
@@ -316,7 +316,7 @@ Namespace BackgroundTasks
             ' Created and run on the worker thread, so its events fire off the UI thread. The
             ' handlers therefore touch the UI only through ReportProgress, which BackgroundWorker
             ' raises as ProgressChanged on the thread that started it.
-            Me.m_GoogleCalendarSync = New GoogleCalendarSync(AmaState.CurrentManager.Id)
+            Me.m_GoogleCalendarSync = New GoogleCalendarSync(WorkspaceState.CurrentUser.Id)
             Me.m_GoogleCalendarSync.SyncSourceForGA = GA_SyncSourceForGA
             AddHandler Me.m_GoogleCalendarSync.DownloadEnded, AddressOf Me.m_GoogleCalendarSync_DownloadEnded
             AddHandler Me.m_GoogleCalendarSync.SendingStarted, AddressOf Me.m_GoogleCalendarSync_SendingStarted
@@ -400,7 +400,7 @@ Namespace BackgroundTasks
         ''' Настройки планировщика по пользователю
         ''' </summary>
         Public Function GetSchedullerOptions() As String Implements ISchedullerExternal.GetSchedullerOptions
-            Dim userData As UserDS = BO.UserBO.GetById(AmaState.CurrentManager.Id)
+            Dim userData As UserDS = BO.UserBO.GetById(WorkspaceState.CurrentUser.Id)
             ' The saved options are returned only when a user row exists and its value is not
             ' empty.
             If userData.User.Count > 0 AndAlso Not userData.User(0).Isscheduller_optionsNull Then
@@ -534,7 +534,7 @@ Namespace BackgroundTasks
                                                         .IsUnread = True,
                                                         .TaskStatus = obj.TaskStatus,
                                                         .AssigneeId = obj.AssigneeId.Value,
-                                                        .Histories = BO.TaskHistoryHelper.CreateHistoryItem(AmaState.CurrentManager),
+                                                        .Histories = BO.TaskHistoryHelper.CreateHistoryItem(WorkspaceState.CurrentUser),
                                                         .Address = obj.Address}
 
                 BO.AppointmentBO.CreateAppointment(appointment)
@@ -580,7 +580,7 @@ Namespace BackgroundTasks
                     Case Else
                         If Not rowAppointment.Ismanproc_idNull AndAlso rowAppointment.manproc_id <> System.Guid.Empty Then
                             Dim logs = New LogsController()
-                            logs.AddLogsToRow(rowAppointment, BuildDeletedMessage(rowAppointment, AmaState.CurrentManager), "Удалена запись", AmaState.CurrentManager, adapter.Appointments(0).manproc_id)
+                            logs.AddLogsToRow(rowAppointment, BuildDeletedMessage(rowAppointment, WorkspaceState.CurrentUser), "Удалена запись", WorkspaceState.CurrentUser, adapter.Appointments(0).manproc_id)
                             logs.SaveLogsToDB()
                         End If
                 End Select
@@ -715,7 +715,7 @@ Namespace BackgroundTasks
                     Exit Sub
                 End If
 
-                Dim pathFolderManager = BO.FileStorageBO.GetManagerFolderPath(AmaState.CurrentManagerId)
+                Dim pathFolderManager = BO.FileStorageBO.GetManagerFolderPath(WorkspaceState.CurrentManagerId)
                 ' Exports go to the "Мероприятия" subfolder of the current manager's folder, which
                 ' is created if missing.
                 pathFolderManager = Path.Combine(pathFolderManager, "Мероприятия")
@@ -756,7 +756,7 @@ Namespace BackgroundTasks
             If OBVEVO.Common.Common.g_IsProPlus Then
                 users = permissionController.GetUserList()
             Else
-                users = permissionController.GetUserList(AmaState.CurrentManagerId)
+                users = permissionController.GetUserList(WorkspaceState.CurrentManagerId)
             End If
 
             For Each manproc As ManagerProcedureDS.ManagerProcedureRow In manadapter.ManagerProcedure
@@ -826,7 +826,7 @@ Namespace BackgroundTasks
             If OBVEVO.Common.Common.g_IsProPlus Then
                 users = permissionController.GetUserList()
             Else
-                users = permissionController.GetUserList(AmaState.CurrentManagerId)
+                users = permissionController.GetUserList(WorkspaceState.CurrentManagerId)
             End If
             ' Maps manproc_id to {procedure name, debtor name}, so each procedure is looked up
             ' once. Ids with no ManagerProcedure row are not cached and are looked up again on
@@ -942,7 +942,7 @@ Namespace BackgroundTasks
                 Return True
             Else
                 Dim operationId As String = GARTARO.Common.CS.AppCommands.CommonEmployer.Create
-                Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, Me.AppState.ProjectGroup, operationId)
+                Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, Me.AppState.ProjectGroup, operationId)
             End If
         End Function
 
@@ -959,7 +959,7 @@ Namespace BackgroundTasks
                 ' Only users whose manager_id is the current manager are listed. Rows with a null
                 ' manager_id are skipped.
                 Dim listUsers = userData.User _
-                                .Where(Function(o) Not o.Ismanager_idNull AndAlso AmaState.CurrentManagerId = o.manager_id) _
+                                .Where(Function(o) Not o.Ismanager_idNull AndAlso WorkspaceState.CurrentManagerId = o.manager_id) _
                                 .ToList()
                 For Each userRow As UserDS.UserRow In listUsers
                     Dim planningUser = New PlanningSectionUser()
@@ -986,7 +986,7 @@ Namespace BackgroundTasks
         ''' </summary>
         Public Function GetCurrentUserId() As String Implements ISchedullerExternal.GetCurrentUserId
             Try
-                Return AmaState.CurrentManager.Id.ToString()
+                Return WorkspaceState.CurrentUser.Id.ToString()
             Catch ex As Exception
                 Logger.ErrorFormat("Ошибка при получении текущего пользователя: {0}", ex)
             End Try

@@ -225,10 +225,10 @@ Namespace DebtorWorkerImport
 
          Dim bridge As New DebtorAccountBridge
          Dim massPaymentAccountInfo As String = String.Empty
-         Using frm As New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, AmaState.MaxSupportDate,
+         Using frm As New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, WorkspaceState.MaxSupportDate,
                                                                      bridge, dsDeptorAccount,
                                                                      manprocID, debtorId,
-                                                                     AmaState.CurrentManager.Id, False, False, False)
+                                                                     WorkspaceState.CurrentUser.Id, False, False, False)
             frm.FormSettings = New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount.FormFormDebtorAccountSetting(GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount.FormSettingFlag.AllFlags)
 
             ' NewRow only creates a row with the table's schema. The row is not added to the table

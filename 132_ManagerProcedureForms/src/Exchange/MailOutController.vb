@@ -34,9 +34,9 @@ Public Class MailOutController
                    {MailActions.ReturnAction, _
                     MailActions.PrintInventoryAction, MailActions.AddCommentAction}) With {.IsVisibleText = True}
 
-        If (ManagerProcedureForms.AmaState.CurrentManagerId <> Guid.Empty) Then
+        If (CreditorClaims.WorkspaceState.CurrentManagerId <> Guid.Empty) Then
             Dim row As ManagerDS.ManagerRow
-            row = ManagerBO.GetById(ManagerProcedureForms.AmaState.CurrentManagerId).Manager(0)
+            row = ManagerBO.GetById(CreditorClaims.WorkspaceState.CurrentManagerId).Manager(0)
             If (Not row.Isdefault_post_addressNull AndAlso row.default_post_address >= 0) Then
                 DirectCast(CommonActions.PrintEnvelopeAction.SubActions(row.default_post_address), ActionToolbar).FontStyle = Drawing.FontStyle.Bold
             End If
@@ -165,7 +165,7 @@ Public Class MailOutController
 
         If (isNew) Then
             Try
-                If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+                If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                     Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                     Exit Sub
                 End If
@@ -177,7 +177,7 @@ Public Class MailOutController
             id = DirectCast(AMAState.CurrentRow, MailOutRow).mail_id
         End If
 
-        Dim form As New MailOutProps.MailOutPropsForm(AMAState.ManProcId, id, ManagerProcedureForms.AmaState.CurrentManager.Id, Nothing, False, False, Nothing, 0)
+        Dim form As New MailOutProps.MailOutPropsForm(AMAState.ManProcId, id, CreditorClaims.WorkspaceState.CurrentUser.Id, Nothing, False, False, Nothing, 0)
         form.ShowDialog(AMAState.MainForm)
 
         DoCommand("Refresh")
@@ -185,7 +185,7 @@ Public Class MailOutController
 
     Private Sub DoCopyMail()
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
             End If
@@ -195,7 +195,7 @@ Public Class MailOutController
 
         Dim id As Guid = DirectCast(AMAState.CurrentRow, MailOutRow).mail_id
 
-        Dim form As New MailOutProps.MailOutPropsForm(AMAState.ManProcId, id, ManagerProcedureForms.AmaState.CurrentManager.Id, Nothing, True, False, Nothing, 0)
+        Dim form As New MailOutProps.MailOutPropsForm(AMAState.ManProcId, id, CreditorClaims.WorkspaceState.CurrentUser.Id, Nothing, True, False, Nothing, 0)
         If (form.ShowDialog(AMAState.MainForm) = DialogResult.OK) Then
             DoCommand("Refresh")
 
@@ -211,7 +211,7 @@ Public Class MailOutController
 
     Private Sub DoReturnMail()
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
                 Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
             End If
@@ -235,7 +235,7 @@ Public Class MailOutController
 
     Protected Sub RegisterResponse()
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
             End If
@@ -250,7 +250,7 @@ Public Class MailOutController
             Alert.Warning(AMAState.MainForm, "Выберите исходящее, на которое требуется зарегистрировать ответ")
             Exit Sub
         End If
-        Dim form = New MailOutProps.ResponseMailOutForm(AMAState.ManProcId, Guid.Empty, ManagerProcedureForms.AmaState.CurrentManager.Id, DirectCast(AMAState.CurrentRow, MailOutRow).mail_id, False)
+        Dim form = New MailOutProps.ResponseMailOutForm(AMAState.ManProcId, Guid.Empty, CreditorClaims.WorkspaceState.CurrentUser.Id, DirectCast(AMAState.CurrentRow, MailOutRow).mail_id, False)
         If (form.ShowDialog(AMAState.MainForm) = DialogResult.OK) Then
             DoCommand("Refresh")
             MailLinksHelper.ShowLinksToOutgoings(AMAState.ManProcId)
@@ -260,7 +260,7 @@ Public Class MailOutController
     Protected Sub ShowPacketRequest()
 
         If DBCommon.ProcedureForPhysical(AMAState.ProcedureID) AndAlso Not Settings.Instance.UseOldPacketRequest Then
-            Dim bridge As New PacketRequestBridge(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.DebtorID, AMAState.ManProcId, AMAState.ProcedureID, AMAState.MainForm)
+            Dim bridge As New PacketRequestBridge(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ManProcId, AMAState.ProcedureID, AMAState.MainForm)
             Dim requestForm = CType(GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, bridge, Nothing, False), GARTARO.PacketRequest.Forms.UnionPacketRequestExternal)
             Using packetRequestForm = New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(requestForm, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.BankOutgoing)
                 bridge.SetOwnerWindow(packetRequestForm)
@@ -280,7 +280,7 @@ Public Class MailOutController
 
     Protected Overrides Sub DoDeleteMail()
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Delete) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Delete) Then
                 Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
             End If
@@ -319,7 +319,7 @@ Public Class MailOutController
 
     Protected Overrides Sub DoPrint()
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
             End If
@@ -332,13 +332,13 @@ Public Class MailOutController
     End Sub
 
     Protected Overrides Sub DoPrintEnvelope(ByVal kind As AddressKind)
-        If (ManagerProcedureForms.AmaState.CurrentManagerId = Guid.Empty) Then
+        If (CreditorClaims.WorkspaceState.CurrentManagerId = Guid.Empty) Then
             Alert.Warning(AMAState.MainForm, "Нужно выбрать процедуру")
             Exit Sub
         End If
 
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
             End If
@@ -356,7 +356,7 @@ Public Class MailOutController
             Dim hidePanel As Boolean
 
             For Each row As MailOutRow In AMAState.SelectedRows
-                envelopeInfo(idx) = EnvelopeBuilder.CreateMailOutEnvelope(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, drow, row, kind, hidePanel)
+                envelopeInfo(idx) = EnvelopeBuilder.CreateMailOutEnvelope(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, drow, row, kind, hidePanel)
                 idx = idx + 1
             Next
             If (hidePanel) Then
@@ -369,7 +369,7 @@ Public Class MailOutController
 
     Protected Overrides Sub DoPrintInventory()
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
             End If
@@ -384,7 +384,7 @@ Public Class MailOutController
 
     Protected Overrides Sub DoAddComment()
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
             End If
@@ -395,7 +395,7 @@ Public Class MailOutController
         AddMailOutComment(AMAState)
     End Sub
 
-    Public Shared Sub AddMailOutComment(ByVal state As ManagerProcedureForms.AmaState)
+    Public Shared Sub AddMailOutComment(ByVal state As CreditorClaims.WorkspaceState)
 
         If (state.SelectedRows.Count > 0) Then
             Dim comment As String = String.Empty
@@ -508,7 +508,7 @@ Public Class MailOutController
         End Try
     End Sub
 
-    Public Shared Sub GenerateInventoryDocument(ByVal state As ManagerProcedureForms.AmaState)
+    Public Shared Sub GenerateInventoryDocument(ByVal state As CreditorClaims.WorkspaceState)
         If (state.SelectedRows.Count > 0) Then
 
             Dim pageList As New ArrayList()
@@ -665,7 +665,7 @@ Public Class MailOutController
                 Dim rightTrimH As String = String.Empty
                 While linesCount < lineList.Count
                     Dim pageCur = lineList.Skip(linesCount).Take(14)
-                    Dim generator As OBVEVO.Reports.BaseGenerator = New OBVEVO.Reports.DocumentGenerator(templateId, state.ManProcId, ManagerProcedureForms.AmaState.CurrentManagerId, state.ProcedureID, state.DebtorID, Nothing, parentId, False, False)
+                    Dim generator As OBVEVO.Reports.BaseGenerator = New OBVEVO.Reports.DocumentGenerator(templateId, state.ManProcId, CreditorClaims.WorkspaceState.CurrentManagerId, state.ProcedureID, state.DebtorID, Nothing, parentId, False, False)
                     generator.MailOutRow = row
                     generator.PrepareParameters(templateId)
                     linesCount = linesCount + 14
@@ -717,14 +717,14 @@ Public Class MailOutController
             Dim day As String = Now.ToString("yyyyMMdd")
             Dim reportName As String = ("Опись_вложений_ф.107" & day)
 
-            OBVEVO.Reports.BO.GenerationBO.OpenWordDocPackage(state.ManProcId, ManagerProcedureForms.AmaState.CurrentManagerId, state.ProcedureID, reportName, templateId, state.DebtorID, pageList, True, False)
+            OBVEVO.Reports.BO.GenerationBO.OpenWordDocPackage(state.ManProcId, CreditorClaims.WorkspaceState.CurrentManagerId, state.ProcedureID, reportName, templateId, state.DebtorID, pageList, True, False)
         End If
 
     End Sub
 
     Private Sub DoCreateMailRegistry()
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
             End If
@@ -797,7 +797,7 @@ Public Class MailOutController
             DBCommon.SetDbValue(row, "notes", String.Empty, DBCommon.DBTypeEnum.String)
             DBCommon.SetDbValue(row, "mail_count", idList.Count, DBCommon.DBTypeEnum.Integer)
             DBCommon.SetDbValue(row, "manproc_id", Util.FormatGuid(AMAState.ManProcId), DBCommon.DBTypeEnum.Guid)
-            AccessInspector.SetRowAuthor(row, ManagerProcedureForms.AmaState.CurrentManager, True, ManagerProcedureForms.AmaState.CurrentManager)
+            AccessInspector.SetRowAuthor(row, CreditorClaims.WorkspaceState.CurrentUser, True, CreditorClaims.WorkspaceState.CurrentUser)
             ds.MailRegistry.AddMailRegistryRow(row)
             Dim resId = MailRegistryBO.Create(ds)
             For Each id In idList
@@ -808,7 +808,7 @@ Public Class MailOutController
 
             SelectRegistryRow(registryNumber)
 
-            Dim docDateTimeFormForm As New MailOutProps.FormConfirmDocDateTime(AMAState.ManProcId, resId, ManagerProcedureForms.AmaState.CurrentManager.Id, False, True)
+            Dim docDateTimeFormForm As New MailOutProps.FormConfirmDocDateTime(AMAState.ManProcId, resId, CreditorClaims.WorkspaceState.CurrentUser.Id, False, True)
             If (docDateTimeFormForm.ShowDialog(AMAState.MainForm) = DialogResult.Cancel And Not docDateTimeFormForm.Saved) Then
                 MailOutBO.DeleteFromMailRegistry(resId, AMAState.ManProcId)
                 If docDateTimeFormForm.newTransactionId <> Guid.Empty Then
@@ -850,13 +850,13 @@ Public Class MailOutController
             msg &= ", заметки: """ & row.notes & """"
         End If
         Dim logs As New LogsController
-        logs.AddLogsToRow(row, "Удалена запись ", msg, ManagerProcedureForms.AmaState.CurrentManager.Id, AMAState.ManProcId)
+        logs.AddLogsToRow(row, "Удалена запись ", msg, CreditorClaims.WorkspaceState.CurrentUser.Id, AMAState.ManProcId)
         logs.SaveLogsToDB()
     End Sub
 
     Private Sub DoExportExcel()
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
             End If
@@ -877,7 +877,7 @@ Public Class MailOutController
             Else
                 CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.OtherDataExportExcelMailout, Nothing)
 
-                Dim excelTable As New GARTARO.Data.CS.Documents.ExportExcel.MailExcelTable(ManagerProcedureForms.AmaState.CurrentManagerId, form.exportExcelModel)
+                Dim excelTable As New GARTARO.Data.CS.Documents.ExportExcel.MailExcelTable(CreditorClaims.WorkspaceState.CurrentManagerId, form.exportExcelModel)
 
                 Dim exportExcelController As New GARTARO.Data.CS.Documents.ExportExcel.ExportExcelController(AMAState.MainForm, excelTable)
                 Dim progress = New FormProgress("Генерация документа", AddressOf exportExcelController.StartGeneratingProcess)
@@ -894,7 +894,7 @@ Public Class MailOutController
         If isReexportPackage Then
 
             Try
-                If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+                If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                     Alert.Warning(AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                     Exit Sub
                 End If

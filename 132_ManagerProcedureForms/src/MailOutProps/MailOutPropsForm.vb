@@ -964,9 +964,9 @@ Partial Public Class MailOutPropsForm
                 Dim creatCorrAvailable = False
 
                 If mb_NewMailOut OrElse mb_IsCopy Then
-                    creatCorrAvailable = PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, mcol_Project, AppCommands.CommonEmployer.Create)
+                    creatCorrAvailable = PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, mcol_Project, AppCommands.CommonEmployer.Create)
                 Else
-                    creatCorrAvailable = PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, mcol_Project, AppCommands.CommonEmployer.Update)
+                    creatCorrAvailable = PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, mcol_Project, AppCommands.CommonEmployer.Update)
                 End If
 
                 If Not creatCorrAvailable Then
@@ -1276,9 +1276,9 @@ Partial Public Class MailOutPropsForm
                 ' Adding files to an unsaved letter needs Create permission, and to a saved one
                 ' Update permission.
                 If mg_MailID = Guid.Empty Then
-                    addFileAvalibale = PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, mcol_Project, AppCommands.CommonEmployer.Create)
+                    addFileAvalibale = PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, mcol_Project, AppCommands.CommonEmployer.Create)
                 Else
-                    addFileAvalibale = PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, mcol_Project, AppCommands.CommonEmployer.Update)
+                    addFileAvalibale = PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, mcol_Project, AppCommands.CommonEmployer.Update)
                 End If
 
                 If Not addFileAvalibale Then
@@ -1314,7 +1314,7 @@ Partial Public Class MailOutPropsForm
 
         Try
             ' Проверяем права на удаление файлов из файлохранилища
-            If OBVEVO.Common.Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, mcol_Project, AppCommands.CommonEmployer.Delete) Then
+            If OBVEVO.Common.Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, mcol_Project, AppCommands.CommonEmployer.Delete) Then
                 Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -1746,7 +1746,7 @@ Partial Public Class MailOutPropsForm
     Private Sub LogRowChanged()
         If LogEvent = True Then
             Dim mailOutLgc As New LogsController()
-            mailOutLgc.AddLogsToRow(mo_MailOutRow, _logTxt, mo_StrEventMailOut, ManagerProcedureForms.AmaState.CurrentManager.Id, mg_ManProcId)
+            mailOutLgc.AddLogsToRow(mo_MailOutRow, _logTxt, mo_StrEventMailOut, CreditorClaims.WorkspaceState.CurrentUser.Id, mg_ManProcId)
             mailOutLgc.SaveLogsToDB(Nothing)
         End If
     End Sub
@@ -1911,9 +1911,9 @@ Partial Public Class MailOutPropsForm
                 Dim creatCorrAvailable = False
 
                 If mb_NewMailOut OrElse mb_IsCopy Then
-                    creatCorrAvailable = PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, mcol_Project, AppCommands.CommonEmployer.Create)
+                    creatCorrAvailable = PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, mcol_Project, AppCommands.CommonEmployer.Create)
                 Else
-                    creatCorrAvailable = PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, mcol_Project, AppCommands.CommonEmployer.Update)
+                    creatCorrAvailable = PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, mcol_Project, AppCommands.CommonEmployer.Update)
                 End If
 
                 If Not creatCorrAvailable Then
@@ -1994,7 +1994,7 @@ Partial Public Class MailOutPropsForm
         Dim registerAccountTransaction As GARTARO.Data.CS.AccountTransaction.Models.AccountTransactionModel
 
         Try
-            If OBVEVO.Common.Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, mcol_Project, AppCommands.CommonEmployer.Create) Then
+            If OBVEVO.Common.Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, mcol_Project, AppCommands.CommonEmployer.Create) Then
                 Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If

@@ -57,12 +57,12 @@ Public Class AboutForm
         Dim strefir_regnum = String.Empty
         ' The registry number is looked up only outside the ProPlus edition and only when a
         ' current manager is selected.
-        If Not OBVEVO.Common.Common.g_IsProPlus AndAlso Not AmaState.CurrentManagerId = Guid.Empty Then
+        If Not OBVEVO.Common.Common.g_IsProPlus AndAlso Not WorkspaceState.CurrentManagerId = Guid.Empty Then
 
             ' Any failure while reading the manager leaves the number empty, so its line is left
             ' out and the window still opens.
             Try
-                Dim dsManager As ManagerDS = ManagerBO.GetById(AmaState.CurrentManagerId)
+                Dim dsManager As ManagerDS = ManagerBO.GetById(WorkspaceState.CurrentManagerId)
 
                 If dsManager.Manager.Count > 0 Then
                     Dim cur_Manager As ManagerDS.ManagerRow = dsManager.Manager(0)

@@ -62,7 +62,7 @@ Public Class AccountGroupPropsForm
 
         Dim bridge As New DebtorAccountBridge
         Dim mprocId = CType(AMABaseController.Instance, MainController).AMAState.ManProcId
-        Dim theDeptorAccountForm = New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount(_sonDoc, _creditorClaimDate, bridge, _deptorAccountDS, mprocId, _managerProcId, AmaState.CurrentManager.Id, False, False, False)
+        Dim theDeptorAccountForm = New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount(_sonDoc, _creditorClaimDate, bridge, _deptorAccountDS, mprocId, _managerProcId, WorkspaceState.CurrentUser.Id, False, False, False)
         ' NewRow only builds a detached row used as a template; it is never added to the table.
         Dim newRow = CType(_deptorAccountDS.DeptorAccount.NewRow(), DeptorAccountDS.DeptorAccountRow)
         newRow.account_type = DebtorBankAccount.AccountTypeId.DeptorAccount

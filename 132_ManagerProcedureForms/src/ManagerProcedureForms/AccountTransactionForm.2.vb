@@ -440,7 +440,7 @@ Partial Public Class AccountTransactionForm
                 ' The cost date is capped at MaxSupportDate, so the tariff lookup never asks for a
                 ' date past the support period. A person is charged PersonCost and a company
                 ' CompanyCost. With no tariff entry, the amount stays unchanged.
-                Dim costDate As Date = If(AmaState.MaxSupportDate < Date.Now, AmaState.MaxSupportDate, Date.Now)
+                Dim costDate As Date = If(WorkspaceState.MaxSupportDate < Date.Now, WorkspaceState.MaxSupportDate, Date.Now)
                 Dim cost As GARTARO.Settings.Model.ElrolorPairCost = GARTARO.Settings.CommonSettings.AMASettings.ElrolorOutcomesCost.Item(costDate)
                 If cost IsNot Nothing Then tbAmount.Text = If(DeptorBO.IsPhysical(deptor), cost.PersonCost, cost.CompanyCost)
                 Dim contact = FindOrCreateContact(False)
@@ -479,7 +479,7 @@ Partial Public Class AccountTransactionForm
                 ' Only when both the support and trial dates have passed is the amount forced to
                 ' zero with a warning. Otherwise the calculated living wage is used, and an empty
                 ' result keeps the current amount.
-                If (AmaState.MaxSupportDate < Date.Now And AmaState.MaxTrialDate < Date.Now) Then
+                If (WorkspaceState.MaxSupportDate < Date.Now And WorkspaceState.MaxTrialDate < Date.Now) Then
                     lblWarningAboutActualData.Visible = True
                     tbAmount.Text = Util.FormatCurrency(0)
                 Else

@@ -262,7 +262,7 @@ Namespace ManagerProcedureForms
             Try
                 ' The rights check applies only in the ProPlus edition. A refusal closes the
                 ' dialog with Cancel, while an error during the check keeps it open with None.
-                If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonEmployer.Create) Then
+                If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Create) Then
                     Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
                     Me.DialogResult = DialogResult.Cancel
                     Return
@@ -447,7 +447,7 @@ Namespace ManagerProcedureForms
 
                 Me.BankCardAccounts = Me._accountData
                 If _accountingType = DBCommon.AccountingTypeEnum.Outcome Then
-                    UserBO.SetOpenCreateFormClaimCur(AmaState.CurrentManager.Id, cbOpenFormDialogCreateClaimCur.Checked, _dbTransaction)
+                    UserBO.SetOpenCreateFormClaimCur(WorkspaceState.CurrentUser.Id, cbOpenFormDialogCreateClaimCur.Checked, _dbTransaction)
                     'здесь будем проверять наличие контакта (по Имени и Фамилии)
                     If _contactId = Guid.Empty Then
                         Dim currentDsContact = ContactBO.ExistsByName(tbPayer.Text, Nothing, _dbTransaction)

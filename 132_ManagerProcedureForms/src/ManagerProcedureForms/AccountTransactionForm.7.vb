@@ -134,14 +134,14 @@ Partial Public Class AccountTransactionForm
     End If
 
     If (CType(cmbAccountTarget.SelectedItem, NameIdComboItem)).Name.Equals("Собственные средства АУ") Then
-      Dim nameManager As String = ManagerBO.GetManagerName(AmaState.CurrentManagerId, False, Nothing, False, Me._dbTransaction)
+      Dim nameManager As String = ManagerBO.GetManagerName(WorkspaceState.CurrentManagerId, False, Nothing, False, Me._dbTransaction)
       Dim idContact As Guid
       Dim managerContactDs As ContactDS = ContactBO.ExistsByName(nameManager, idContact, Me._dbTransaction)
 
       If managerContactDs.Contact.Count > 0 Then
         _contactId = managerContactDs.Contact(0).contact_id
       Else
-        managerContactDs = ContactBO.GetById(ManagerBO.CreateContactForManager(ManagerBO.GetById(AmaState.CurrentManagerId, Me._dbTransaction).Manager(0), Me._dbTransaction), Me._dbTransaction, Nothing)
+        managerContactDs = ContactBO.GetById(ManagerBO.CreateContactForManager(ManagerBO.GetById(WorkspaceState.CurrentManagerId, Me._dbTransaction).Manager(0), Me._dbTransaction), Me._dbTransaction, Nothing)
 
         _contactId = managerContactDs.Contact(0).contact_id
         AuditLogger.Audit(managerContactDs, "", Me._manProcId, Me._dbTransaction)
@@ -289,7 +289,7 @@ Partial Public Class AccountTransactionForm
     messageTitle &= "Требование " + StringUtils.CreditorQueueName2(tmpRowClaim._queue, tmpRowClaim._part)
 
     Dim claimLogs As New LogsController()
-    claimLogs.AddLogsToRow(tmpRowClaim, messageTitle, message, AmaState.CurrentManager.Id, _manProcId)
+    claimLogs.AddLogsToRow(tmpRowClaim, messageTitle, message, WorkspaceState.CurrentUser.Id, _manProcId)
     claimLogs.SaveLogsToDB(_dbTransaction)
   End Sub
 
@@ -347,7 +347,7 @@ Partial Public Class AccountTransactionForm
     If Me._hasChanges Then
       Dim transactionLogs As New LogsController()
 
-      transactionLogs.AddLogsToRow(rowAccount, Me._accountSourceText, Me._accountTargetText, AmaState.CurrentManager.Id, _manProcId)
+      transactionLogs.AddLogsToRow(rowAccount, Me._accountSourceText, Me._accountTargetText, WorkspaceState.CurrentUser.Id, _manProcId)
       transactionLogs.SaveLogsToDB(_dbTransaction)
 
     End If

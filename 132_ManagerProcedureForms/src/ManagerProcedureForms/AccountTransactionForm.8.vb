@@ -363,7 +363,7 @@ Partial Public Class AccountTransactionForm
             'Проверка уровня доступа
 
             If (OBVEVO.Common.Common.g_IsProPlus AndAlso
-            (Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create))) Then
+            (Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create))) Then
 
                 OBVEVO.Common.Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
@@ -447,7 +447,7 @@ Partial Public Class AccountTransactionForm
             ' is off. Only the first claim is edited.
             If showClaimDialog AndAlso
                 (Me.GetCreditorRegistryDS.CreditorClaim.Count > 0) AndAlso
-                    (Not OBVEVO.Data.BO.UserBO.GetById(AmaState.CurrentManager.Id).User(0).open_create_form_claim_cur) Then
+                    (Not OBVEVO.Data.BO.UserBO.GetById(WorkspaceState.CurrentUser.Id).User(0).open_create_form_claim_cur) Then
 
                 Dim frm As New ClaimEditDialog(Me.GetCreditorRegistryDS.CreditorClaim(0), _manProcId, False)
 
@@ -596,7 +596,7 @@ Partial Public Class AccountTransactionForm
             ' Adding an attachment needs the Create permission for the project group. Check errors
             ' are logged and cancel the action.
             If (OBVEVO.Common.Common.g_IsProPlus AndAlso
-             (Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create))) Then
+             (Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create))) Then
 
                 OBVEVO.Common.Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
@@ -622,7 +622,7 @@ Partial Public Class AccountTransactionForm
         Try
             ' Printing is gated by the same Create permission as adding.
             If (OBVEVO.Common.Common.g_IsProPlus AndAlso
-            (Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create))) Then
+            (Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create))) Then
 
                 OBVEVO.Common.Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub
@@ -654,7 +654,7 @@ Partial Public Class AccountTransactionForm
             ' Deleting needs the Delete permission and then an explicit confirmation. The file is
             ' removed from storage, not only from the list.
             If (OBVEVO.Common.Common.g_IsProPlus AndAlso
-             (Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Delete))) Then
+             (Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Delete))) Then
 
                 OBVEVO.Common.Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Exit Sub

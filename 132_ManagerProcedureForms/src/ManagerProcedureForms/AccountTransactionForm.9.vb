@@ -80,7 +80,7 @@ Partial Public Class AccountTransactionForm
                 Dim selectedAccountRow = CType(_debtorAccountDataSet.DeptorAccount.NewRow(), DeptorAccountDS.DeptorAccountRow)
 
                 Dim sf As Guid = CType(AMABaseController.Instance, MainController).AMAState.ManProcId
-                Dim ownerForm As New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, AmaState.MaxSupportDate, debtorAccountBridge, _debtorAccountDataSet, sf, GetManProcRow.deptor_id, AmaState.CurrentManager.Id, False, False, False)
+                Dim ownerForm As New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, WorkspaceState.MaxSupportDate, debtorAccountBridge, _debtorAccountDataSet, sf, GetManProcRow.deptor_id, WorkspaceState.CurrentUser.Id, False, False, False)
 
                 ' The type comes from the paired account combo. With nothing picked there, the
                 ' type is the enum's zero value.

@@ -190,7 +190,7 @@ Public Class AccountTransactionHelper
 
         transaction.notes = String.Format("Исходящий номер {0}, {1}", registry.registry_number, registry.registry_name)
 
-        OBVEVO.Data.AccessInspector.SetRowAuthor(transaction, AmaState.CurrentManager, True, AmaState.CurrentManager)
+        OBVEVO.Data.AccessInspector.SetRowAuthor(transaction, WorkspaceState.CurrentUser, True, WorkspaceState.CurrentUser)
         accountData.AccountTransaction.AddAccountTransactionRow(transaction)
 
         Return accountData
@@ -220,7 +220,7 @@ Public Class AccountTransactionHelper
         transaction.outcome_is_confirmed = True
         transaction.is_outcome_on_procedure = True
 
-        OBVEVO.Data.AccessInspector.SetRowAuthor(transaction, AmaState.CurrentManager, True, AmaState.CurrentManager)
+        OBVEVO.Data.AccessInspector.SetRowAuthor(transaction, WorkspaceState.CurrentUser, True, WorkspaceState.CurrentUser)
         accountData.AccountTransaction.AddAccountTransactionRow(transaction)
 
         Return accountData
@@ -283,7 +283,7 @@ Public Class AccountTransactionHelper
 
         outcome.is_outcome_on_procedure = False
         outcome.cur_claim_id = claim.claim_id
-        OBVEVO.Data.AccessInspector.SetRowAuthor(outcome, AmaState.CurrentManager, True, AmaState.CurrentManager)
+        OBVEVO.Data.AccessInspector.SetRowAuthor(outcome, WorkspaceState.CurrentUser, True, WorkspaceState.CurrentUser)
         result.AccountTransaction.AddAccountTransactionRow(outcome)
 
         'merge ==================================================================
@@ -340,7 +340,7 @@ Public Class AccountTransactionHelper
         t2.subcategory = outcome.subcategory
         t2.is_outcome_on_procedure = False
         t2.cur_claim_id = outcome.cur_claim_id
-        OBVEVO.Data.AccessInspector.SetRowAuthor(t2, AmaState.CurrentManager, True, AmaState.CurrentManager)
+        OBVEVO.Data.AccessInspector.SetRowAuthor(t2, WorkspaceState.CurrentUser, True, WorkspaceState.CurrentUser)
         accountData.AccountTransaction.AddAccountTransactionRow(t2)
     End Sub
 

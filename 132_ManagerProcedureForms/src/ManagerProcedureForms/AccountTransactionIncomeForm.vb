@@ -9,7 +9,7 @@ Public Class AccountTransactionIncomeForm
     Implements IAccountTransactionIncome
 
 
-    Private ReadOnly Property CurrentAmaState As AmaState
+    Private ReadOnly Property CurrentAmaState As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get

@@ -157,7 +157,7 @@ Partial Public Class ActionEditForm
         ' The permission check runs only in the Pro Plus edition. Elsewhere the operation is
         ' always allowed.
         If g_IsProPlus Then
-            bHasPermission = PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
+            bHasPermission = PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
         End If
         If Not bHasPermission Then
             Alert.Warning(Me, PermissionChecker.NotEnoughAccessLevel())
@@ -211,7 +211,7 @@ Partial Public Class ActionEditForm
 
         Dim bHasPermission As Boolean = True
         If g_IsProPlus Then
-            bHasPermission = PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
+            bHasPermission = PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
         End If
         If Not bHasPermission Then
             Alert.Warning(Me, PermissionChecker.NotEnoughAccessLevel())
@@ -488,7 +488,7 @@ Partial Public Class ActionEditForm
         Dim lgc As New LogsController
         lgc.AddLogsToRow(assport, "Создана запись ",
                          DescribeMailOut(assport),
-                         Global.ManagerProcedureForms.AmaState.CurrentManager.Id, _procedureId)
+                         Global.CreditorClaims.WorkspaceState.CurrentUser.Id, _procedureId)
 
         ' The log is saved at once, independently of any later save of the mail record.
         lgc.SaveLogsToDB()

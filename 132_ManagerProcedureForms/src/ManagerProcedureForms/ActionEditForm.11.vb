@@ -200,7 +200,7 @@ Namespace ManagerProcedureForms
 
       ' Permission is checked only in the ProPlus edition; otherwise adding is always allowed.
       If OBVEVO.Common.Common.g_IsProPlus Then
-        isCanAdd = PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, CommonEmployer.Create)
+        isCanAdd = PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Create)
       End If
 
       If Not isCanAdd Then

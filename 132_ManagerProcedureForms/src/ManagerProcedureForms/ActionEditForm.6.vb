@@ -331,7 +331,7 @@ Partial Public Class ActionEditForm
         ' Edit permission is checked only in the ProPlus edition. Otherwise the action is always
         ' editable.
         If OBVEVO.Common.Common.g_IsProPlus Then
-            canEdit = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update)
+            canEdit = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update)
         End If
         chkDone.Enabled = canEdit
         chkHided.Checked = DBCommon.BoolDBValue(_viewActionRow, "a_is_hided")

@@ -373,7 +373,7 @@ Namespace ManagerProcedureForms
 
         Public Function GetSroJson() As String
             _log.WarnFormat("AssemblyController начали выполнение GetSRO")
-            Return JsonDBFactory.GetSRO(AmaState.CurrentManagerId)
+            Return JsonDBFactory.GetSRO(WorkspaceState.CurrentManagerId)
         End Function
 
         Public Function GetDebtorHeirJson() As String

@@ -195,8 +195,8 @@ Partial Public Class AssemblyController
                 ' The stored current meeting date and ID are rewritten together, and only when the
                 ' stored date differs from the cached meeting's date.
                 If GetCurrentAssemblyDate(Me.AssemblyType) <> assemblyAdapter.AssemblyDate Then
-                    BO.ManagerProcedureBO.SetCurrentAssemblyDate(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, assemblyAdapter.AssemblyDate, False)
-                    BO.ManagerProcedureBO.SetCurrentAssemblyIdByType(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, assemblyAdapter.AssemblyID, Me.AssemblyType)
+                    BO.ManagerProcedureBO.SetCurrentAssemblyDate(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, assemblyAdapter.AssemblyDate, False)
+                    BO.ManagerProcedureBO.SetCurrentAssemblyIdByType(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, assemblyAdapter.AssemblyID, Me.AssemblyType)
                 End If
 
                 Dim document = New ActionEditForm(AMAState.ManProcId, row.action_id, row.document_id, CType(View, Form), True, Nothing, AddressOf AfterFoprmClosedHandler, "")
@@ -308,7 +308,7 @@ Partial Public Class AssemblyController
                         For Each representativeId In g.[Select](Function(y) y.Id)
                             Dim representativeRow = BO.AssemblyRepresentativeBO.GetByID(representativeId).AssemblyRepresentative.FirstOrDefault()
                             If (representativeRow IsNot Nothing) Then
-                                myListToPrintEnv.Add(EnvelopeBuilder.CreateRepresentativeEnvelope(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, fromWho, representativeRow, AddressKind.DefaultAddress, AMAState.DebtorID))
+                                myListToPrintEnv.Add(EnvelopeBuilder.CreateRepresentativeEnvelope(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, fromWho, representativeRow, AddressKind.DefaultAddress, AMAState.DebtorID))
                             End If
                         Next
 
@@ -316,7 +316,7 @@ Partial Public Class AssemblyController
                         ' Committee members are not looked up. Name and address come straight from
                         ' the JSON.
                         For Each member In g
-                            myListToPrintEnv.Add(EnvelopeBuilder.CreateAddresseeEnvelope(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, fromWho, member.FullName, member.Address, AddressKind.DefaultAddress, AMAState.DebtorID))
+                            myListToPrintEnv.Add(EnvelopeBuilder.CreateAddresseeEnvelope(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, fromWho, member.FullName, member.Address, AddressKind.DefaultAddress, AMAState.DebtorID))
                         Next
                     Case Else
                         For Each id In g.[Select](Function(y) y.Id)
@@ -324,7 +324,7 @@ Partial Public Class AssemblyController
                             ' hold fewer envelopes than members sent.
                             Dim workerRow = BO.ContactBO.GetById(id, Nothing, Nothing).Contact.FirstOrDefault()
                             If (workerRow IsNot Nothing) Then
-                                myListToPrintEnv.Add(EnvelopeBuilder.CreateContactEnvelope(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, fromWho, workerRow, AddressKind.DefaultAddress, AMAState.DebtorID))
+                                myListToPrintEnv.Add(EnvelopeBuilder.CreateContactEnvelope(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, fromWho, workerRow, AddressKind.DefaultAddress, AMAState.DebtorID))
                             End If
                         Next
                 End Select
@@ -345,7 +345,7 @@ Partial Public Class AssemblyController
         Dim tSetting As New FormDataAboutMessageEfrsbSetting()
 
         ' Once MaxSupportDate is in the past, the button to find a message by number is hidden.
-        If ManagerProcedureForms.AmaState.MaxSupportDate < DateTime.Now Then
+        If CreditorClaims.WorkspaceState.MaxSupportDate < DateTime.Now Then
             tSetting.HideFindByMessageNumberBtn = True
         End If
         Dim ResultDataAboutMessageEfrsbModel As DataAboutMessageEfrsbModel = OpenFormDataAboutMessageEfrsb(tempDataAboutMessageEfrsbModel, pageMessage, tSetting, AMAState.MainForm)
@@ -442,7 +442,7 @@ Partial Public Class AssemblyController
 
         Dim tSetting As New FormDataAboutMessageEfrsbSetting()
 
-        If ManagerProcedureForms.AmaState.MaxSupportDate < DateTime.Now Then
+        If CreditorClaims.WorkspaceState.MaxSupportDate < DateTime.Now Then
             tSetting.HideFindByMessageNumberBtn = True
         End If
 

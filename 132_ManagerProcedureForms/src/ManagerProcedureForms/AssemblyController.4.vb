@@ -37,13 +37,13 @@ Namespace ManagerProcedureForms
 
         Public Function GetManagerWorkAddress() As String
             _log.WarnFormat("AssemblyController начали выполнение GetManagerWorkAddress")
-            Return JsonDBFactory.GetManagerWorkAddress(ManagerProcedureForms.AmaState.CurrentManagerId)
+            Return JsonDBFactory.GetManagerWorkAddress(CreditorClaims.WorkspaceState.CurrentManagerId)
         End Function
 
         Public Function GetDefaultAddressesForAssembly(parametersJson As String, flag As Boolean) As String
             _log.WarnFormat("AssemblyController начали выполнение GetDefaultAddressesForAssembly")
             Dim res As String = JsonDBFactory.GetDefaultAddressesForAssembly(
-                                           ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.DebtorID,
+                                           CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.DebtorID,
                                            Me.AMAState.ManProcId, Me.AssemblyType, parametersJson, flag)
             _log.WarnFormat("AssemblyController закончили выполнение GetDefaultAddressesForAssembly")
             Return res
@@ -67,7 +67,7 @@ Namespace ManagerProcedureForms
                     ' so that date is switched to the cached assembly's date only while the report
                     ' form is open. Both assignments pass False as the last argument.
                     If startDate <> assemblyCache.AssemblyDate Then
-                        ManagerProcedureBO.SetCurrentAssemblyDate(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, assemblyCache.AssemblyDate, False)
+                        ManagerProcedureBO.SetCurrentAssemblyDate(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, assemblyCache.AssemblyDate, False)
                     End If
                     ' The same derived id is passed twice: once as it is, and once to look up this
                     ' procedure's own action id through GetActionId.
@@ -85,7 +85,7 @@ Namespace ManagerProcedureForms
                     ' is unchanged once the form closes. It is compared against the cache again
                     ' because the dialog runs in between.
                     If startDate <> assemblyCache.AssemblyDate Then
-                        ManagerProcedureBO.SetCurrentAssemblyDate(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, startDate, False)
+                        ManagerProcedureBO.SetCurrentAssemblyDate(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, startDate, False)
                     End If
                 Catch ex As Exception
                     Alert.Error("Ошибка при печати пакета бюллетеней", ex, Nothing)
@@ -110,7 +110,7 @@ Namespace ManagerProcedureForms
 
         Public Function GetAgenda() As String
             _log.WarnFormat("AssemblyController - начали выполнение GetProceduresAgenda")
-            Return JsonDBFactory.GetProceduresAgenda(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AssemblyType, Me.AMAState.ManProcId)
+            Return JsonDBFactory.GetProceduresAgenda(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AssemblyType, Me.AMAState.ManProcId)
         End Function
 
         Public Function GetFullAgenda() As String
@@ -189,12 +189,12 @@ Namespace ManagerProcedureForms
 
         Public Function GetDefaultReceptionTime() As String
             _log.WarnFormat("AssemblyController начали выполнение GetDefaultReceptionTimeJson")
-            Return JsonDBFactory.GetDefaultReceptionTimeJson(ManagerProcedureForms.AmaState.CurrentManagerId)
+            Return JsonDBFactory.GetDefaultReceptionTimeJson(CreditorClaims.WorkspaceState.CurrentManagerId)
         End Function
 
         Public Sub SetDefaultReceptionTime(startTime As String, endTime As String)
             _log.WarnFormat("AssemblyController начали выполнение SetDefaultReceptionTime")
-            JsonDBFactory.SetDefaultReceptionTime(ManagerProcedureForms.AmaState.CurrentManagerId, startTime, endTime)
+            JsonDBFactory.SetDefaultReceptionTime(CreditorClaims.WorkspaceState.CurrentManagerId, startTime, endTime)
         End Sub
 
         Public Function GetRosreestr() As String

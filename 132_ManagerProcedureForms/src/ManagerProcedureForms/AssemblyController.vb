@@ -225,7 +225,7 @@ Partial Public Class AssemblyController
             _log.WarnFormat("AssemblyController внутри SaveJsonToDB - получили данные из кэша")
 
             _log.WarnFormat("AssemblyController внутри SaveJsonToDB - начали установку текущего собрания")
-            ManagerProcedureBO.SetCurrentAssemblyIdByType(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, currentAssembly.AssemblyID, AssemblyType)
+            ManagerProcedureBO.SetCurrentAssemblyIdByType(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, currentAssembly.AssemblyID, AssemblyType)
             _log.WarnFormat("AssemblyController внутри SaveJsonToDB - закончили установку текущего собрания ")
         End If
         _log.WarnFormat("AssemblyController закончили выполнение SaveJsonToDB")
@@ -372,7 +372,7 @@ Partial Public Class AssemblyController
         ' Tasks are created only when CreateToDB returned a row.
         If assemblyRow IsNot Nothing Then
             _log.WarnFormat("AssemblyController внутри CreateNewAssembly - начали создавать запись о задачах по собранию в БД")
-            AssemblyAppointmentBO.CreateAppointmentForAssembly(assemblyRow, ManagerProcedureForms.AmaState.CurrentManager)
+            AssemblyAppointmentBO.CreateAppointmentForAssembly(assemblyRow, CreditorClaims.WorkspaceState.CurrentUser)
             _log.WarnFormat("AssemblyController внутри CreateNewAssembly - закончили создавать запись о задачах по собранию в БД")
         End If
 
@@ -380,7 +380,7 @@ Partial Public Class AssemblyController
         GetAssemblyJsonById(newAssembly.AssemblyID.ToString())
 
         _log.WarnFormat("AssemblyController внутри CreateNewAssembly - начали установку текущего собрания в ManagerProcedure")
-        ManagerProcedureBO.SetCurrentAssemblyIdByType(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, newAssembly.AssemblyID, AssemblyType)
+        ManagerProcedureBO.SetCurrentAssemblyIdByType(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, newAssembly.AssemblyID, AssemblyType)
         _log.WarnFormat("AssemblyController внутри CreateNewAssembly - закончили установку текущего собрания в ManagerProcedure")
 
         ' Analytics failures are swallowed so they cannot abort a meeting that is already created.

@@ -66,7 +66,7 @@ Namespace ManagerProcedureForms
         End Sub
         Private Function GetAssembles() As AssemblyAdapter
 
-            Dim dsProcedure = ManagerProcedureBO.GetById(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID)
+            Dim dsProcedure = ManagerProcedureBO.GetById(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID)
             Dim proc As ManagerProcedureDS.ManagerProcedureRow
             Dim assemblyID = Guid.Empty
             If dsProcedure.ManagerProcedure.Count > 0 Then

@@ -166,7 +166,7 @@ Namespace ManagerProcedureForms
             ' When g_IsProPlus is False every operation is allowed; otherwise PermissionChecker
             ' decides for the current manager and project group.
             If OBVEVO.Common.Common.g_IsProPlus = False Then Return True
-            Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, operation)
+            Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, operation)
         End Function
     End Class
 
@@ -357,7 +357,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Sub SendMessageToEfrsb(ByVal message As String)
-            OBVEVO.Interop.Elrolor.PostTradeMessage(Global.ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm, message)
+            OBVEVO.Interop.Elrolor.PostTradeMessage(Global.CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm, message)
             ' The statistic is sent only after posting; if PostTradeMessage throws, none is
             ' recorded.
             DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.AuctionEFRSB, Nothing)

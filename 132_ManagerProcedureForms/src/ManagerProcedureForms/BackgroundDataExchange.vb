@@ -209,7 +209,7 @@ Namespace ManagerProcedureForms
 
                 Try
 
-                    Dim currentUser As UserDS = UserBO.GetById(AmaState.CurrentManager.Id)
+                    Dim currentUser As UserDS = UserBO.GetById(WorkspaceState.CurrentUser.Id)
 
                     If currentUser.User.Count = 0 Then
                         Throw New InvalidOperationException("Пользователь не был найден в базе данных")
@@ -328,8 +328,8 @@ Namespace ManagerProcedureForms
         Private Function BuildSettings(isPartial As Boolean) As DataTransferSettings
 
             Dim settings As New DataTransferSettings
-            settings.UserId = AmaState.CurrentManager.Id
-            settings.ManagerId = AmaState.CurrentManagerId
+            settings.UserId = WorkspaceState.CurrentUser.Id
+            settings.ManagerId = WorkspaceState.CurrentManagerId
             settings.AMAVersion = OBVEVO.Common.Settings.Instance.PRODUCT_VERSION_FULL
             settings.AddElrolorOutcomes = activeSettings.AddElrolorOutcomes
             settings.IsConfirmedOutcomes = activeSettings.IsConfirmedOutcomes
@@ -353,7 +353,7 @@ Namespace ManagerProcedureForms
                 .Procedures = GetProcedures(isPartial)
                 .Token = LicenseManager2.CurrentLicense.license_id
                 .ContractNumber = LicenseManager2.ContractNumber
-                .ProductEdition = AmaState.ProductEdition
+                .ProductEdition = WorkspaceState.ProductEdition
                 .ContentSyncPath = activeSettings.ContentSyncPath
                 .SendKmForBidding = activeSettings.SendKmForBidding
                 .IsSendDebtorsDebt = Not LicenseInfo2.Current.IsTrial AndAlso Not LicenseInfo2.Current.IsSupportExpired AndAlso HasClientSupport()
@@ -404,7 +404,7 @@ Namespace ManagerProcedureForms
                 ' Using disposes the connection. Setting the variable to Nothing afterwards keeps
                 ' the Finally block from closing it again.
                 Using connection
-                    dataExchNotes = DataExchangeBO.GetProcedureListByManagerId(AmaState.CurrentManagerId, connection)
+                    dataExchNotes = DataExchangeBO.GetProcedureListByManagerId(WorkspaceState.CurrentManagerId, connection)
                     connection.Close()
                 End Using
                 connection = Nothing
@@ -480,7 +480,7 @@ Namespace ManagerProcedureForms
             Dim lastTime As DateTime = DateTime.MinValue
             Dim userData As UserDS = Nothing
             Using connection As IDbConnection = CreateConnection()
-                userData = UserBO.GetById(AmaState.CurrentManager.Id, connection)
+                userData = UserBO.GetById(WorkspaceState.CurrentUser.Id, connection)
                 connection.Close()
             End Using
 
@@ -523,7 +523,7 @@ Namespace ManagerProcedureForms
             Dim datePart As String = moment.ToString("yyyy-MM-dd")
             Dim timePart As String = moment.ToString("HH-mm")
 
-            Dim userLogin As String = AmaState.CurrentManager.Login
+            Dim userLogin As String = WorkspaceState.CurrentUser.Login
 
             ' Relative path of the form yyyy-MM-dd\yyyy-MM-dd_HH-mm_login.txt. Runs by the same
             ' user within the same minute produce the same name.
@@ -680,7 +680,7 @@ Namespace ManagerProcedureForms
                 logRow.start_date = moment
                 logRow.finish_date = moment
                 logRow.filepath = GetLogFilePath(moment)
-                logRow.user_id = AmaState.CurrentManager.Id
+                logRow.user_id = WorkspaceState.CurrentUser.Id
                 logRow.is_started_by_timer = True
 
                 dataSet.DataExchangeLog.AddDataExchangeLogRow(logRow)
@@ -1012,7 +1012,7 @@ Namespace ManagerProcedureForms
                 Dim dataSet = New DataExchangeLogDS()
                 Dim logRow As DataExchangeLogDS.DataExchangeLogRow = dataSet.DataExchangeLog.NewDataExchangeLogRow()
 
-                logRow.user_id = AmaState.CurrentManager.Id
+                logRow.user_id = WorkspaceState.CurrentUser.Id
                 logRow.description = "Ошибка при обновлении данных."
                 Dim moment As DateTime = DateTime.Now
                 logRow.filepath = GetLogFilePath(moment)

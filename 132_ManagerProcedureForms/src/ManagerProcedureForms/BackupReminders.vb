@@ -4,7 +4,7 @@ Imports System.Text
 Namespace ManagerProcedureForms
 ''' <summary>
 ''' Keeps one AddBackup reminder for the current manager that recurs every 14 days. Needs
-''' AmaState.CurrentManager to be set.
+''' WorkspaceState.CurrentUser to be set.
 ''' </summary>
 Public Class BackupReminders
 
@@ -39,9 +39,9 @@ Public Class BackupReminders
         oAppointment.Type = GARTARO.Domain.AppointmentType.AddBackup
         oAppointment.IsUnread = True
         oAppointment.UpdatedDate = DateTime.Now
-        oAppointment.Histories = OBVEVO.Data.BO.TaskHistoryHelper.CreateHistoryItem(AmaState.CurrentManager)
-        oAppointment.AuthorID = AmaState.CurrentManager.Id
-        oAppointment.AssigneeId = AmaState.CurrentManager.Id
+        oAppointment.Histories = OBVEVO.Data.BO.TaskHistoryHelper.CreateHistoryItem(WorkspaceState.CurrentUser)
+        oAppointment.AuthorID = WorkspaceState.CurrentUser.Id
+        oAppointment.AssigneeId = WorkspaceState.CurrentUser.Id
         oAppointment.TaskStatus = GARTARO.Domain.TaskStatus.NotConfirmed
         OBVEVO.Data.BO.AppointmentBO.CreateAppointment(oAppointment, Nothing)
     End Sub
@@ -57,10 +57,10 @@ Public Class BackupReminders
         appointment.IsUnread = True
         appointment.Done = False
         If appointment.AuthorID = Guid.Empty Then
-            appointment.AuthorID = AmaState.CurrentManager.Id
+            appointment.AuthorID = WorkspaceState.CurrentUser.Id
         End If
         If appointment.AssigneeId = Guid.Empty Then
-            appointment.AssigneeId = AmaState.CurrentManager.Id
+            appointment.AssigneeId = WorkspaceState.CurrentUser.Id
         End If
         appointment.UpdatedDate = DateTime.Now
         appointment.TaskStatus = GARTARO.Domain.TaskStatus.NotConfirmed

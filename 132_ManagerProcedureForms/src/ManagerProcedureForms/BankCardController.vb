@@ -147,7 +147,7 @@ Namespace ManagerProcedureForms
                     Dim pg As ProjectGroup
                     pg = ProjectGroupController.Instance.GetByManProcId(MyState.ManProcID, Nothing)
                     allowed =
-                        PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, pg, GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
+                        PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, pg, GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
                     If Not allowed Then
                         MessageBox.Show(PermissionChecker.NotEnoughAccessLevel)
                         Return
@@ -172,7 +172,7 @@ Namespace ManagerProcedureForms
                 If (Common.g_IsProPlus) Then
                     ' Editing uses the same Create permission, but the result only goes to the
                     ' dialog as canCreate and never stops it from opening.
-                    allowed = PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, pg, GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
+                    allowed = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, pg, GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
                 End If
 
             Catch ex As Exception
@@ -187,7 +187,7 @@ Namespace ManagerProcedureForms
             MyState.CurrentCardID = id
             Dim newCard As Boolean = id = Guid.Empty
 
-            Dim cardForm As New DebtorCardForm(MyState.DebtorID, MyState.ManProcID, AmaState.CurrentManager.Id, id, newCard, canCreate)
+            Dim cardForm As New DebtorCardForm(MyState.DebtorID, MyState.ManProcID, WorkspaceState.CurrentUser.Id, id, newCard, canCreate)
             If cardForm.ShowDialog = Windows.Forms.DialogResult.OK Then
                 ' The parent form's result becomes OK only when the dialog reports an account
                 ' update.
@@ -214,7 +214,7 @@ Namespace ManagerProcedureForms
                         ' earlier deletions and leaves the rest untouched.
                         DebtorBankCardBO.Delete(card.card_id)
 
-                        GARTARO.Data.CS.ActionLog.Controllers.ActionLogController.TrySaveDebtorBankCardInfoInDB(MyState.ManProcID, AmaState.CurrentManager.Id,
+                        GARTARO.Data.CS.ActionLog.Controllers.ActionLogController.TrySaveDebtorBankCardInfoInDB(MyState.ManProcID, WorkspaceState.CurrentUser.Id,
                                                                                                  ActionType.Delete, card,
                                                                                                  Nothing)
 

@@ -24,7 +24,7 @@ Partial Public Class ClaimQueueForm2
         scaleFactor = 1
     End Sub
 
-    Public ReadOnly Property AMAState As ManagerProcedureForms.AmaState
+    Public ReadOnly Property AMAState As CreditorClaims.WorkspaceState
         Get
             Return CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
         End Get

@@ -20,7 +20,7 @@ Namespace ManagerProcedureForms
     Public Class ClipboardRegistryImporter
         Dim _logger As ILog = LogManager.GetLogger(GetType(ClipboardRegistryImporter))
 
-        Private ReadOnly Property CurrentState() As AmaState
+        Private ReadOnly Property CurrentState() As WorkspaceState
             Get
                 Return CType(AMABaseController.Instance, MainController).AMAState
             End Get

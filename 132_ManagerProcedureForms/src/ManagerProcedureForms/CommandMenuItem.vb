@@ -35,7 +35,7 @@ Public Class CommandMenuItem
 
 #Region "Свойства"
     ''' <summary> Состояние программы </summary>
-    Protected ReadOnly Property AMAState() As AmaState
+    Protected ReadOnly Property AMAState() As WorkspaceState
         Get
             Return DirectCast(UIBase.AMABaseController.Instance, MainController).AMAState
         End Get

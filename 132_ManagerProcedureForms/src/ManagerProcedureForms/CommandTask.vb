@@ -70,7 +70,7 @@ Public Class CommandTask
 #End Region
 #Region "Свойства"
     ''' <summary> Состояние программы </summary>
-    Protected ReadOnly Property AMAState() As AmaState
+    Protected ReadOnly Property AMAState() As WorkspaceState
         Get
             ' Throws if the controller instance is not a MainController.
             Return DirectCast(UIBase.AMABaseController.Instance, MainController).AMAState

@@ -36,7 +36,7 @@ Public Class ContractAddendumForm
         cmbPaymentType.DataSource = OBVEVO.Data.DBCommon.PaymentTypeNames()
     End Sub
 
-    Protected ReadOnly Property AMAState() As Global.ManagerProcedureForms.AmaState
+    Protected ReadOnly Property AMAState() As Global.CreditorClaims.WorkspaceState
         Get
             Return (CType(AMABaseController.Instance, MainController)).AMAState
         End Get

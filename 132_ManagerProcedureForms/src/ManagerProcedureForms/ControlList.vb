@@ -53,7 +53,7 @@ Namespace ManagerProcedureForms
         Private Components As System.ComponentModel.IContainer
         Private m_imageBackground As String
 
-        Protected ReadOnly Property AMAState() As AmaState
+        Protected ReadOnly Property AMAState() As WorkspaceState
             Get
                 Return CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
             End Get
@@ -437,7 +437,7 @@ Namespace ManagerProcedureForms
         End Property
 
 
-        Protected ReadOnly Property AMAState() As AmaState
+        Protected ReadOnly Property AMAState() As WorkspaceState
             Get
                 Return CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
             End Get

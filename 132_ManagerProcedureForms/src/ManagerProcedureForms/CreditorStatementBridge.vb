@@ -78,7 +78,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Private Function CreateFor(creditorStatement As CreditorStatementInfo) As GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting
-            Dim AFormDataAboutMessageEfrsbSetting = New GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting(AmaState.MaxSupportDate) With {
+            Dim AFormDataAboutMessageEfrsbSetting = New GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting(WorkspaceState.MaxSupportDate) With {
                 .InstructionNumber = Interop.Instruction.InstructionUrlIds.BlncRgstrCrdtrs,
                 .AdditionalFormHeight = 50,
                 .AdditionDataInfos = New List(Of FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting.AdditionDataInfo)

@@ -53,7 +53,7 @@ Partial Public Class CreditorsNotificationForm
         End Get
     End Property
 
-    Private ReadOnly Property CurrentAmaState() As AmaState
+    Private ReadOnly Property CurrentAmaState() As WorkspaceState
         Get
             ' Throws InvalidCastException if the controller instance is not a MainController.
             Return CType(AMABaseController.Instance, MainController).AMAState
@@ -427,7 +427,7 @@ Partial Public Class CreditorsNotificationForm
                             File.Copy(htmlDoc, splitFilePath, True)
                             Directory.Delete(Path.GetDirectoryName(htmlDoc), True)
                             ComBO.OpenWordDocument(splitFilePath, True, False, False, False, False, "")
-                            LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, AmaState.CurrentManager?.Id,
+                            LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                                fname, splitFilePath,
                                                                                Nothing,
                                                                                ActionType.PrintDocument,
@@ -435,7 +435,7 @@ Partial Public Class CreditorsNotificationForm
                                                                                "Document")
                         Else
                             ComBO.OpenWordDocument(htmlDoc, True, False, False, False, False, "")
-                            LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, AmaState.CurrentManager?.Id,
+                            LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                                fname, htmlDoc,
                                                                                Nothing,
                                                                                ActionType.PrintDocument,
@@ -649,7 +649,7 @@ Partial Public Class CreditorsNotificationForm
                             If openFolderAfter Then
                                 Process.Start(outputFolder)
                             End If
-                            LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, AmaState.CurrentManager?.Id,
+                            LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                                fname, total_pdfPath,
                                                                                Nothing,
                                                                                ActionType.PrintDocument,
@@ -789,7 +789,7 @@ Partial Public Class CreditorsNotificationForm
                     ' Each existing PDF is logged separately under its own file name.
                     For Each destPdfPath In contentDictionary.Values.Where(Function(item) item IsNot Nothing AndAlso File.Exists(item))
                         Dim name = New FileInfo(destPdfPath).Name
-                        LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, AmaState.CurrentManager?.Id,
+                        LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                            name, destPdfPath,
                                                                            Nothing,
                                                                            ActionType.PrintDocument,

@@ -35,7 +35,7 @@ Namespace ManagerProcedureForms
         Private _worker As BackgroundWorker
         Dim _bw_formParams As BackgroundWorker
 
-        Private ReadOnly Property CurrentAmaState As AmaState
+        Private ReadOnly Property CurrentAmaState As WorkspaceState
             Get
                 Return CType(AMABaseController.Instance, MainController).AMAState
             End Get
@@ -51,7 +51,7 @@ Namespace ManagerProcedureForms
             Me.AutoScaleDimensions = New SizeF(120.0F, 120.0F)
             Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
             userId = ownerId
-            client = New GoogleCalendarClient(AmaState.CurrentManager.Id)
+            client = New GoogleCalendarClient(WorkspaceState.CurrentUser.Id)
             exchangeSettings = GetSettingsFromDB()
 
             AddHandler Load, AddressOf LoadDataExchangePage
@@ -129,8 +129,8 @@ Namespace ManagerProcedureForms
 #Region "Support"
 
         Public Function GetSupportIsActive() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.GetSupportIsActive
-            AmaState.CheckSupportDate()
-            Return AmaState.MaxSupportDate.Date >= DateTime.Now.Date
+            WorkspaceState.CheckSupportDate()
+            Return WorkspaceState.MaxSupportDate.Date >= DateTime.Now.Date
         End Function
 
         Public Function GetIsTrial() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.GetIsTrial
@@ -139,7 +139,7 @@ Namespace ManagerProcedureForms
 
         Public Sub ShowActivateSupportForm() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.ShowActivateSupportForm
             LicenseManager3.OpenRsitBuyPage()
-            AmaState.CheckSupportDate()
+            WorkspaceState.CheckSupportDate()
             WebBrowser.Navigate(PathHelper.DataExchangeHtmlPath)
             SetContextMenuItemForInputElement()
         End Sub
@@ -177,14 +177,14 @@ Namespace ManagerProcedureForms
         Public Function GetDatamartProceduresCount() As Integer Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.GetDatamartProceduresCount
             Dim AvailableIDs As List(Of Guid)
             Dim availableProceduresIds As List(Of Guid)
-            Dim proceduresForExportToDatamart = DataExchangeBO.GetDatamartProceduresGuids(AmaState.CurrentManagerId, Nothing)
+            Dim proceduresForExportToDatamart = DataExchangeBO.GetDatamartProceduresGuids(WorkspaceState.CurrentManagerId, Nothing)
 
             AvailableIDs = New List(Of Guid)()
             availableProceduresIds = New List(Of Guid)()
             If OBVEVO.Common.Common.g_IsProPlus Then
                 Dim ProPlusFunctional = 3 'функционал в проф+
                 Dim UserPermissionController = New GARTARO.Data.CS.UserPermission.UserPermissionController(OBVEVO.Data.DB.g_Connection)
-                Dim availableProjectGroups As List(Of GARTARO.Domain.ProjectGroup) = UserPermissionController.GetAvailableProjectGroup(AmaState.CurrentManager, ProPlusFunctional)
+                Dim availableProjectGroups As List(Of GARTARO.Domain.ProjectGroup) = UserPermissionController.GetAvailableProjectGroup(WorkspaceState.CurrentUser, ProPlusFunctional)
                 AvailableIDs = UserPermissionController.GetAvailableProceduresIdByProjectGroupList(availableProjectGroups)
             End If
 
@@ -209,7 +209,7 @@ Namespace ManagerProcedureForms
         Public Sub SaveAllDataExchangeProcedures(ByVal proceduresJson As String) Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.SaveAllDataExchangeProcedures
             Dim serializer As New JavaScriptSerializer()
             Dim selectList As Object() = serializer.DeserializeObject(proceduresJson)
-            Dim dataExchangeTable As OBVEVO.Data.DataExchangeDS = OBVEVO.Data.BO.DataExchangeBO.GetProcedureListByManagerId(AmaState.CurrentManagerId, Nothing)
+            Dim dataExchangeTable As OBVEVO.Data.DataExchangeDS = OBVEVO.Data.BO.DataExchangeBO.GetProcedureListByManagerId(WorkspaceState.CurrentManagerId, Nothing)
 
             For Each procData As Dictionary(Of String, Object) In selectList
                 Dim manProcId = New Guid(procData("ManProcId").ToString())
@@ -257,7 +257,7 @@ Namespace ManagerProcedureForms
         ''' Store settings into DB and update SettingsProviders
         ''' </summary>
         Public Sub SaveDataExchangeUserOptions(ByVal optionsJson As String) Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.SaveDataExchangeUserOptions
-            Dim userId As Guid = AmaState.CurrentManager.Id
+            Dim userId As Guid = WorkspaceState.CurrentUser.Id
             Dim TempSettings = OBVEVO.Model.DataExchange.DataExchangeSettingsSerializer.SerializeSettings(exchangeSettings)
             exchangeSettings = OBVEVO.Model.DataExchange.DataExchangeSettingsSerializer.DeserializeSettings(optionsJson)
             exchangeSettings.SaveCourtDocs = True
@@ -311,7 +311,7 @@ Namespace ManagerProcedureForms
         ''' Возвращает все настройки пользователя.
         ''' </summary>
         Private Function GetSettingsFromDB() As UserDataExchangeSettings
-            Dim dt = UserBO.GetById(AmaState.CurrentManager.Id)
+            Dim dt = UserBO.GetById(WorkspaceState.CurrentUser.Id)
             Dim userSett As UserDataExchangeSettings = Nothing
             If dt.User.Count > 0 Then
                 Dim usRow = dt.User(0)
@@ -445,7 +445,7 @@ Namespace ManagerProcedureForms
 #Region "AcceptOfferts"
 
         Public Function GetManagerAcceptOffertsData() As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.GetManagerAcceptOffertsData
-            Dim managerDataExchangeRows As DataExchangeDS = ManagerDataExchangeBO.GetByManagerId(AmaState.CurrentManagerId, Nothing, Nothing)
+            Dim managerDataExchangeRows As DataExchangeDS = ManagerDataExchangeBO.GetByManagerId(WorkspaceState.CurrentManagerId, Nothing, Nothing)
 
             If (managerDataExchangeRows.ManagerDataExchange.Count > 0) Then
                 Dim managerDataExchangeRow As DataExchangeDS.ManagerDataExchangeRow = managerDataExchangeRows.ManagerDataExchange(0)
@@ -470,7 +470,7 @@ Namespace ManagerProcedureForms
                 Dim managerDataExchangeRow As DataExchangeDS.ManagerDataExchangeRow = (New DataExchangeDS()).ManagerDataExchange.NewManagerDataExchangeRow()
                 managerDataExchangeRow.is_accept_data_mart = dataPart.IsAcceptDatamart
                 managerDataExchangeRow.is_accept_access = dataPart.IsAcceptAccess
-                managerDataExchangeRow.manager_id = AmaState.CurrentManagerId
+                managerDataExchangeRow.manager_id = WorkspaceState.CurrentManagerId
 
                 ManagerDataExchangeBO.UpdateAcceptStatusByManagerId(managerDataExchangeRow, Nothing, Nothing)
 
@@ -543,8 +543,8 @@ Namespace ManagerProcedureForms
 
             Dim transferSettings As New DataTransferSettings
             transferSettings.AMAVersion = OBVEVO.Common.Settings.Instance.PRODUCT_VERSION_FULL.ToString()
-            transferSettings.ManagerId = AmaState.CurrentManagerId
-            transferSettings.UserId = AmaState.CurrentManager.Id
+            transferSettings.ManagerId = WorkspaceState.CurrentManagerId
+            transferSettings.UserId = WorkspaceState.CurrentUser.Id
             transferSettings.SaveCourtDocs = True
             transferSettings.GetCourtDates = True
             transferSettings.AddElrolorOutcomes = dataExchangeSett.AddElrolorOutcomes
@@ -563,7 +563,7 @@ Namespace ManagerProcedureForms
             transferSettings.Procedures = proceduresListForTransferData
             transferSettings.Token = LicenseManager2.CurrentLicense.license_id
             transferSettings.ContractNumber = LicenseManager2.ContractNumber
-            transferSettings.ProductEdition = AmaState.ProductEdition
+            transferSettings.ProductEdition = WorkspaceState.ProductEdition
             transferSettings.SendKmForBidding = dataExchangeSett.SendKmForBidding
 
             transferSettings.IsSendDebtorsDebt = Not LicenseInfo2.Current.IsTrial AndAlso Not LicenseInfo2.Current.IsSupportExpired AndAlso HasMimelioSubscription()
@@ -588,7 +588,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Public Function GetSchedullerOptions() As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.GetSchedullerOptions
-            Dim dt = UserBO.GetById(AmaState.CurrentManager.Id)
+            Dim dt = UserBO.GetById(WorkspaceState.CurrentUser.Id)
 
             If dt.User.Count > 0 Then
                 If Not dt.User(0).Isscheduller_optionsNull Then
@@ -809,14 +809,14 @@ NotDefaultBrowser:
         End Function
 
         Private Function GetAvailabelProcedureListUI() As List(Of ProcedureItem2)
-            Dim table As DataExchangeDS = DataExchangeBO.GetProcedureListByManagerId(AmaState.CurrentManagerId, Nothing)
+            Dim table As DataExchangeDS = DataExchangeBO.GetProcedureListByManagerId(WorkspaceState.CurrentManagerId, Nothing)
             Dim proceduresList As List(Of ProcedureItem2) = New List(Of ProcedureItem2)()
             Dim AvailableIDs = New List(Of Guid)()
 
             If OBVEVO.Common.Common.g_IsProPlus Then
                 Dim ProPlusFunctional = 3 'функционал в проф+
                 Dim UserPermissionController = New GARTARO.Data.CS.UserPermission.UserPermissionController(OBVEVO.Data.DB.g_Connection)
-                Dim availableProjectGroups As List(Of GARTARO.Domain.ProjectGroup) = UserPermissionController.GetAvailableProjectGroup(AmaState.CurrentManager, ProPlusFunctional)
+                Dim availableProjectGroups As List(Of GARTARO.Domain.ProjectGroup) = UserPermissionController.GetAvailableProjectGroup(WorkspaceState.CurrentUser, ProPlusFunctional)
                 AvailableIDs = UserPermissionController.GetAvailableProceduresIdByProjectGroupList(availableProjectGroups)
             End If
 
@@ -838,9 +838,9 @@ NotDefaultBrowser:
         Private Function GetAvailabelProcedureList(pageNumber As Integer) As List(Of ProcedureItem2)
             Dim dataExchangeRows As List(Of DataExchangeDS.DataExchangeRow)
             If GARTARO.DBHelpers.DBCommandsHelper.IsPostgresql(OBVEVO.Data.DB.g_Connection) Then
-                dataExchangeRows = OBVEVO.Data.BO.DataExchangeBO.GetProcedureListByManagerIdAndPagePG(AmaState.CurrentManagerId, pageNumber, Nothing).DataExchange.ToList()
+                dataExchangeRows = OBVEVO.Data.BO.DataExchangeBO.GetProcedureListByManagerIdAndPagePG(WorkspaceState.CurrentManagerId, pageNumber, Nothing).DataExchange.ToList()
             Else
-                dataExchangeRows = OBVEVO.Data.BO.DataExchangeBO.GetProcedureListByManagerId(AmaState.CurrentManagerId, Nothing).DataExchange.Skip(pageNumber * 10).Take(10).ToList()
+                dataExchangeRows = OBVEVO.Data.BO.DataExchangeBO.GetProcedureListByManagerId(WorkspaceState.CurrentManagerId, Nothing).DataExchange.Skip(pageNumber * 10).Take(10).ToList()
             End If
             Dim procedures As List(Of ProcedureItem2) = New List(Of ProcedureItem2)()
             Dim AvailableIDs = New List(Of Guid)()
@@ -849,7 +849,7 @@ NotDefaultBrowser:
             If OBVEVO.Common.Common.g_IsProPlus Then
                 Dim ProPlusFunctional = 3 'функционал в проф+
                 Dim UserPermissionController = New GARTARO.Data.CS.UserPermission.UserPermissionController(OBVEVO.Data.DB.g_Connection)
-                Dim availableProjectGroups As List(Of GARTARO.Domain.ProjectGroup) = UserPermissionController.GetAvailableProjectGroup(AmaState.CurrentManager, ProPlusFunctional)
+                Dim availableProjectGroups As List(Of GARTARO.Domain.ProjectGroup) = UserPermissionController.GetAvailableProjectGroup(WorkspaceState.CurrentUser, ProPlusFunctional)
                 AvailableIDs = UserPermissionController.GetAvailableProceduresIdByProjectGroupList(availableProjectGroups)
             End If
 

@@ -84,8 +84,8 @@ Namespace ManagerProcedureForms
       ' the new bridge.
       Dim DeptorAccountDS As OBVEVO.Data.DeptorAccountDS = OBVEVO.Data.BO.DeptorAccountBO.GetByDeptorId(DebtorId)
       Return New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount(LicenseManager2.CurrentLicense.license_id,
-                                                                ManagerProcedureForms.AmaState.MaxSupportDate, bridge, DeptorAccountDS, ManProcId, DebtorId,
-                                                                ManagerProcedureForms.AmaState.CurrentManager.Id, True, False, False)
+                                                                CreditorClaims.WorkspaceState.MaxSupportDate, bridge, DeptorAccountDS, ManProcId, DebtorId,
+                                                                CreditorClaims.WorkspaceState.CurrentUser.Id, True, False, False)
     End Function
 
   End Class

@@ -54,11 +54,11 @@ Public Class DatabaseUpdateWorker
     Private Shared _addContactShortName As Boolean = True
 
     Public Shared Function GetConnectedDbVersion() As AMAVersion
-        Return AmaState.ConnectedDBVersion
+        Return WorkspaceState.ConnectedDBVersion
     End Function
 
     Public Shared Function GetAppDbVersion() As AMAVersion
-        Return AmaState.DBVersionApp
+        Return WorkspaceState.DBVersionApp
     End Function
 
     Public Shared Function IsDatabaseUpToDate() As Boolean
@@ -103,7 +103,7 @@ Public Class DatabaseUpdateWorker
         _currentVersion = GetConnectedDbVersion()
         _newVersion = GetAppDbVersion()
 
-        Me._versionReleases = AmaState.GetVersionReleases()
+        Me._versionReleases = WorkspaceState.GetVersionReleases()
     End Sub
 
     Protected Overrides Sub OnDoWork(ByVal e As System.ComponentModel.DoWorkEventArgs)
@@ -1167,7 +1167,7 @@ Public Class DatabaseUpdateWorker
     End Sub
 
     Private Sub UpdateFederalAuctions()
-        Dim updTo3981 = New FaUpdate.FaUpdater(AmaState.CurrentManagerId)
+        Dim updTo3981 = New FaUpdate.FaUpdater(WorkspaceState.CurrentManagerId)
         updTo3981.Update()
     End Sub
 

@@ -28,7 +28,7 @@ Namespace ManagerProcedureForms
             groupParents = New Dictionary(Of Guid, Guid)
         End Sub
 
-        Public Sub SendSelectedObjects(session As AmaState)
+        Public Sub SendSelectedObjects(session As WorkspaceState)
             Dim selectedObjectsIsCorrected As Boolean = HasValidSelection(session)
 
             If Not selectedObjectsIsCorrected Then
@@ -124,7 +124,7 @@ Namespace ManagerProcedureForms
                 Else
                     Call RunDataTransfer(session)
 
-                    EnableUserSendKmForBidding(AmaState.CurrentManager.Id)
+                    EnableUserSendKmForBidding(WorkspaceState.CurrentUser.Id)
 
                     Call EnableProcedureSendKmForBidding(session.ManProcId)
 
@@ -133,7 +133,7 @@ Namespace ManagerProcedureForms
             End If
         End Sub
 
-        Private Function HasValidSelection(session As AmaState) As Boolean
+        Private Function HasValidSelection(session As WorkspaceState) As Boolean
             ' Only the first selected row is checked. A row with an empty item_id counts as no
             ' selection.
             If (session.SelectedRows Is Nothing) OrElse (session.SelectedRows.Count = 0) Then Return False
@@ -148,7 +148,7 @@ Namespace ManagerProcedureForms
         Public Function CheckDatamartAccepted() As Boolean
             Dim accept As Boolean = False
 
-            Dim exchangeData As DataExchangeDS = ManagerDataExchangeBO.GetByManagerId(AmaState.CurrentManagerId, Nothing, Nothing)
+            Dim exchangeData As DataExchangeDS = ManagerDataExchangeBO.GetByManagerId(WorkspaceState.CurrentManagerId, Nothing, Nothing)
 
             ' With no data-exchange row for the manager, accept stays False and no consent dialog
             ' is shown. The caller then returns without a message.
@@ -161,7 +161,7 @@ Namespace ManagerProcedureForms
                     If accept Then
                         ' Consent is stored only when granted. A refusal leaves the stored value
                         ' unchanged, so the dialog appears again on the next send.
-                        ManagerDataExchangeBO.UpdateIsAcceptDatamart(AmaState.CurrentManagerId, accept)
+                        ManagerDataExchangeBO.UpdateIsAcceptDatamart(WorkspaceState.CurrentManagerId, accept)
                     End If
                 End If
             End If
@@ -187,7 +187,7 @@ Namespace ManagerProcedureForms
         Private Function TryAuthorize(datamartClient As Client) As Boolean
             Dim datamartHelper As New DatamartAuthHelper(DB.g_Connection)
 
-            Dim currentManagerId As Guid = AmaState.CurrentManagerId
+            Dim currentManagerId As Guid = WorkspaceState.CurrentManagerId
 
             ' Password sign-in is preferred. Otherwise a token is used, built from the current
             ' license id and contract number.
@@ -218,7 +218,7 @@ Namespace ManagerProcedureForms
         End Function
 
 
-        Private Function ShowExposureSettings(session As AmaState,
+        Private Function ShowExposureSettings(session As WorkspaceState,
                            recipients As ExposureRecipients,
                            selectedItems As IEnumerable(Of ItemListDS.ItemListRow)) As ExposureSelection
             Dim exposureSettings = New Exposure_settings
@@ -547,7 +547,7 @@ Namespace ManagerProcedureForms
         ''' The transfer runs with every sync feature off except sending items for bidding, for this
         ''' one procedure only.
         ''' </summary>
-        Private Sub RunDataTransfer(session As AmaState)
+        Private Sub RunDataTransfer(session As WorkspaceState)
             'Подготовка настроек перед запуском передачи данных
             Dim licenseId As String = ""
 
@@ -560,8 +560,8 @@ Namespace ManagerProcedureForms
             Dim procedures As List(Of DataTransferProcedureInfoShort) = BuildProcedureList(session.ManProcId)
 
             transferSettings.AMAVersion = Settings.Instance.PRODUCT_VERSION_FULL.ToString()
-            transferSettings.ManagerId = AmaState.CurrentManagerId
-            transferSettings.UserId = AmaState.CurrentManager.Id
+            transferSettings.ManagerId = WorkspaceState.CurrentManagerId
+            transferSettings.UserId = WorkspaceState.CurrentUser.Id
             transferSettings.SaveCourtDocs = False
             transferSettings.GetCourtDates = False
             transferSettings.AddElrolorOutcomes = False
@@ -576,7 +576,7 @@ Namespace ManagerProcedureForms
             transferSettings.Procedures = procedures
             transferSettings.Token = licenseId
             transferSettings.ContractNumber = LicenseManager2.ContractNumber
-            transferSettings.ProductEdition = AmaState.ProductEdition
+            transferSettings.ProductEdition = WorkspaceState.ProductEdition
             transferSettings.SendKmForBidding = True
             transferSettings.IsSendDebtorsDebt = False
             transferSettings.LoadControlPersons = False

@@ -173,7 +173,7 @@ Namespace ManagerProcedureForms
         Dim searchUrl = $"{OBVEVO.Common.Settings.Instance.ALinkAnalytics}/rest/company?auth_token={token}&query=%QUERY&limit=40&offset=0&ver={ver}&options[category]=&options[region]=&options[city]=&options[street]=&options[ogrn]=&options[inn]=&options[okpo]=&options[bik]=&options[kpp]=&options[court]="
         ' Compared with the local time, so support counts as active up to and including the moment
         ' it expires.
-        Dim supportIsActive = AmaState.MaxSupportDate >= Date.Now
+        Dim supportIsActive = WorkspaceState.MaxSupportDate >= Date.Now
         Return JsonConvert.SerializeObject(New SearchSettings With {
                                             .Token = token, .SearchUrl = searchUrl, .SupportIsActive = supportIsActive, .SearchAvailable = searchAvailible, .Version = ver})
       Catch

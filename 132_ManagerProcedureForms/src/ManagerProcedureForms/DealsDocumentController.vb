@@ -84,7 +84,7 @@ Namespace ManagerProcedureForms
       _framework = owner
     End Sub
 
-    Public ReadOnly Property AMAState As AmaState
+    Public ReadOnly Property AMAState As WorkspaceState
       Get
         Return CType(AMABaseController.Instance, MainController).AMAState
       End Get

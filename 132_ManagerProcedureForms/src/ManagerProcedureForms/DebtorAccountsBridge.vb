@@ -14,7 +14,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Private _projectGroups As New Dictionary(Of Guid, GARTARO.Domain.ProjectGroup)()
 
-        Protected ReadOnly Property AMAState As AmaState
+        Protected ReadOnly Property AMAState As WorkspaceState
             Get
                 Return CType(AMABaseController.Instance, MainController).AMAState
             End Get
@@ -50,7 +50,7 @@ Namespace ManagerProcedureForms
                         Dim projectGroup As GARTARO.Domain.ProjectGroup = GARTARO.Data.CS.UserPermission.ProjectGroupController.Instance.GetByManProcId(AMAState.ManProcId, Nothing)
                         _projectGroups.Add(AMAState.ManProcId, projectGroup)
                     End If
-                    If Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroups(AMAState.ManProcId), command) Then
+                    If Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroups(AMAState.ManProcId), command) Then
                         OBVEVO.Common.Alert.Warning(owner, GARTARO.UserPermission.PermissionChecker.NotEnoughAccessLevel())
                         Return False
                     End If
@@ -78,15 +78,15 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Function GetMaxSupportDate() As Date Implements IDebtorAccountsTabBridge.GetMaxSupportDate
-            Return AmaState.MaxSupportDate
+            Return WorkspaceState.MaxSupportDate
         End Function
 
         ''' <summary>
         ''' Returns Guid.Empty when no manager is set in the current state.
         ''' </summary>
         Public Function GetCurrentAmaUserId() As Guid Implements IDebtorAccountsTabBridge.GetCurrentAmaUserId
-            If AmaState.CurrentManager IsNot Nothing Then
-                Return AmaState.CurrentManager.Id
+            If WorkspaceState.CurrentUser IsNot Nothing Then
+                Return WorkspaceState.CurrentUser.Id
             Else
                 Return Guid.Empty
             End If
@@ -108,7 +108,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Function ShowFormDebtorAccountOperations(debtorId As Guid, manProcId As Guid, accountId As Guid, mode As Integer, owner As Form) As Boolean Implements IDebtorAccountsTabBridge.ShowFormDebtorAccountOperations
-            Dim managerId As Guid = AmaState.CurrentManagerId
+            Dim managerId As Guid = WorkspaceState.CurrentManagerId
             Dim form As New Global.BackgroundTasks.PacketRequestBankForm(debtorId, managerId, manProcId, accountId, mode)
             Using form
                 Return DirectCast(form, Form).ShowDialog(owner) = DialogResult.OK
@@ -122,7 +122,7 @@ Namespace ManagerProcedureForms
         Public Sub ShowFormBankPacketRequest(owner As Form) Implements IDebtorAccountsTabBridge.ShowFormBankPacketRequest
             ' The bridge captures the current manager, debtor, procedure and ManProcId at the
             ' moment of the call. Later state changes are not seen by an open form.
-            Dim bridge As New PacketRequestBridge(AmaState.CurrentManagerId, AMAState.DebtorID, AMAState.ManProcId, AMAState.ProcedureID, owner)
+            Dim bridge As New PacketRequestBridge(WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ManProcId, AMAState.ProcedureID, owner)
             Dim external As GARTARO.PacketRequest.Forms.Interfaces.IBankPacketRequestExternal = GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildBankPacketRequestExternal(DB.g_Connection, bridge, Nothing, False)
             Using form As New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(external, PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.Bank)
                 ' Once the form exists, the bridge's owner window is moved from the caller to the

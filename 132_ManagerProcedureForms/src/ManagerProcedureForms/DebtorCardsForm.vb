@@ -175,7 +175,7 @@ Public Class DebtorCardsForm
             ' Permission checks apply only in the ProPlus edition. Any exception during the check
             ' is treated as a denial.
             If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonEmployer.Create) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Create) Then
 
                 Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
@@ -192,7 +192,7 @@ Public Class DebtorCardsForm
     Private Sub ChangeCardProperties_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnChangeCardData.Click
         Try
             If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonEmployer.Update) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Update) Then
 
                 Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
@@ -209,7 +209,7 @@ Public Class DebtorCardsForm
     Private Sub BntBlockUnblock_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnBlockCard.Click
         Try
             If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonEmployer.Update) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Update) Then
 
                 Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
@@ -230,7 +230,7 @@ Public Class DebtorCardsForm
     Private Sub btnDeleteCard_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDeleteCard.Click
         Try
             If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonEmployer.Update) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Update) Then
 
                 Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
@@ -247,7 +247,7 @@ Public Class DebtorCardsForm
     Private Sub btnBankTransferCertificate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnBankTransferCertificate.Click
         Try
             If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonEmployer.Create) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Create) Then
 
                 Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return

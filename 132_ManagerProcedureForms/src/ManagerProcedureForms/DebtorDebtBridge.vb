@@ -16,7 +16,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Private Shared Log As log4net.ILog = log4net.LogManager.GetLogger(GetType(DebtorDebtBridge))
 
-        Protected ReadOnly Property AMAState As AmaState
+        Protected ReadOnly Property AMAState As WorkspaceState
             Get
                 Return CType(AMABaseController.Instance, MainController).AMAState
             End Get
@@ -57,7 +57,7 @@ Namespace ManagerProcedureForms
         End Property
 
         Public Function GetCurrentUser() As GARTARO.Domain.User Implements IDebtorDebtBridge.GetCurrentUser
-            Return AmaState.CurrentManager
+            Return WorkspaceState.CurrentUser
         End Function
 
         Public Function GetCurrentProjectGroup() As GARTARO.Domain.ProjectGroup Implements IDebtorDebtBridge.GetCurrentProjectGroup
@@ -93,8 +93,8 @@ Namespace ManagerProcedureForms
             ' Support info is refreshed before the check, so a support period renewed during the
             ' session is seen. If MaxSupportDate is already past, only the inactive-support dialog
             ' appears and no extract is requested.
-            AmaState.RefreshSupportInfo()
-            If AmaState.MaxSupportDate < Date.Now Then
+            WorkspaceState.RefreshSupportInfo()
+            If WorkspaceState.MaxSupportDate < Date.Now Then
                 Dim supportForm As New InactiveSupportForm() With {.StartPosition = FormStartPosition.CenterParent}
                 supportForm.ShowDialog(Nothing)
                 Return
@@ -110,7 +110,7 @@ Namespace ManagerProcedureForms
             End If
             ' The extract is written to the current procedure's storage folder under fileName. A
             ' False result is reported to the user as "no register data found".
-            Dim folder As String = FileStorageBO.GetProcedureFolderPath(AmaState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, Nothing)
+            Dim folder As String = FileStorageBO.GetProcedureFolderPath(WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, Nothing)
             If Not OBVEVO.Common.ExtractFromEGRUL.GenerateExtract(inn, ogrn, folder, fileName) Then
                 OBVEVO.Common.Alert.Info(owner, "Для контрагента с указанными данными не найдено информации на ЕГРЮЛ. " & vbCrLf & "Проверьте правильность заполнения полей ОГРН и ИНН.")
             End If
@@ -266,12 +266,12 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Private Function TryAuthorize(client As gartaro.datamart.Client) As Boolean
             Dim authHelper As New DatamartAuthHelper(DB.g_Connection)
-            If authHelper.CanAuthByPassword(AmaState.CurrentManagerId) Then
-                Return authHelper.TryAuthByPassword(client, AmaState.CurrentManagerId)
+            If authHelper.CanAuthByPassword(WorkspaceState.CurrentManagerId) Then
+                Return authHelper.TryAuthByPassword(client, WorkspaceState.CurrentManagerId)
             Else
                 Dim licenseId As String = LicenseManager2.CurrentLicense.license_id
                 Dim workplaceKey As String = LicenseInfo2.Current.WorkplaceKey
-                Return authHelper.TryAuthByTokenWithManagerData(client, AmaState.CurrentManagerId, licenseId, workplaceKey)
+                Return authHelper.TryAuthByTokenWithManagerData(client, WorkspaceState.CurrentManagerId, licenseId, workplaceKey)
             End If
         End Function
 

@@ -65,14 +65,14 @@ Public Class DebtorList
         ' the manager has 0 to 4 debtors.
         If LicenseState.LicenseState IsNot Nothing AndAlso LicenseState.LicenseState.deptor_limit > 0 Then
 
-            Dim deptor = DeptorBO.GetByManagerId(AmaState.CurrentManagerId, True)
+            Dim deptor = DeptorBO.GetByManagerId(WorkspaceState.CurrentManagerId, True)
             If deptor.Deptor.Count < LicenseState.LicenseState.deptor_limit Then
 
-                Dim f As New DebtorLimitDialog(AmaState.CurrentManagerId, deptor.Deptor.Count)
+                Dim f As New DebtorLimitDialog(WorkspaceState.CurrentManagerId, deptor.Deptor.Count)
                 ' Returns Nothing when the limit dialog is cancelled. The limit id that is chosen
                 ' goes to the editor.
                 If (f.ShowDialog() = DialogResult.OK) Then
-                    Return New DebtorEditorDialog(AmaState.CurrentManagerId, f.LimitId, _deptorId)
+                    Return New DebtorEditorDialog(WorkspaceState.CurrentManagerId, f.LimitId, _deptorId)
                 End If
 
             Else
@@ -93,7 +93,7 @@ Public Class DebtorList
 
         ' Loaded before the limit check because the same dataset also receives the new row in
         ' GetDeptor.
-        Dim deptor = DeptorBO.GetByManagerId(AmaState.CurrentManagerId, True)
+        Dim deptor = DeptorBO.GetByManagerId(WorkspaceState.CurrentManagerId, True)
         If LicenseState.LicenseState IsNot Nothing AndAlso LicenseState.LicenseState.deptor_limit > 0 Then
             If deptor.Deptor.Count < (LicenseState.LicenseState.deptor_limit) Then
 
@@ -169,7 +169,7 @@ Public Class DebtorList
             row.phone = contact.phone
             row.fax = contact.fax
 
-            row.manager_id = AmaState.CurrentManagerId
+            row.manager_id = WorkspaceState.CurrentManagerId
             deptor.Deptor.AddDeptorRow(row)
 
             ' Saved before the editor because the editor loads the debtor by deptor_id.
@@ -180,7 +180,7 @@ Public Class DebtorList
             End If
 
             If showEditor AndAlso isEmptyRequireFields Then
-                Dim deptorFolder As New DebtorEditorDialog(AmaState.CurrentManagerId, row.deptor_id, _deptorId)
+                Dim deptorFolder As New DebtorEditorDialog(WorkspaceState.CurrentManagerId, row.deptor_id, _deptorId)
                 If deptorFolder.ShowDialog() <> Windows.Forms.DialogResult.OK Then
                     DeptorBO.Delete(row.deptor_id)
                     Return Nothing

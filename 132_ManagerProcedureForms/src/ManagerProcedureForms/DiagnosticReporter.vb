@@ -52,7 +52,7 @@ Namespace ManagerProcedureForms
 
         Public Shared Function GetManagerFullName() As String
             Try
-                Dim managerId As Guid = AmaState.CurrentManagerId
+                Dim managerId As Guid = WorkspaceState.CurrentManagerId
                 ' Falls back to the last manager stored in settings when none is selected in this
                 ' session.
                 If Guid.Empty = managerId Then managerId = OBVEVO.Common.Settings.Instance.ALastManager

@@ -114,7 +114,7 @@ Public Class DocumentActions2
 	''' Checks run in a fixed order and the first matching set wins, so an id placed in two sets is
 	''' handled only by the earlier branch. False means the id is not handled here.
 	''' </summary>
-	Public Shared Function OpenDocumentForRequest(ByVal sonDoc As Long, ByVal state As AmaState) As Boolean
+	Public Shared Function OpenDocumentForRequest(ByVal sonDoc As Long, ByVal state As WorkspaceState) As Boolean
 
 		' Обработка LORDATEC
 		If PauSonDocIds.Contains(sonDoc) Then
@@ -147,7 +147,7 @@ Public Class DocumentActions2
 					.ShowDialog(state.MainForm)
 				End With
 			Else
-				Dim bridge As New PacketRequestBridge(AmaState.CurrentManagerId, state.DebtorID, state.ManProcId, state.ProcedureID, state.MainForm)
+				Dim bridge As New PacketRequestBridge(WorkspaceState.CurrentManagerId, state.DebtorID, state.ManProcId, state.ProcedureID, state.MainForm)
 				Dim packetRequestExternal = PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, bridge, SingleDocById(sonDoc), False)
 				Using unionPacketRequestForm = New UnionPacketRequestForm(packetRequestExternal, PathHelper.FormsPath, PacketRequestKind.Forced)
 					' The bridge receives the union form as its owner before the form is shown.
@@ -161,7 +161,7 @@ Public Class DocumentActions2
 
 		' Уведомление кредиторов о введении процедуры
 		If NotifySingleDocById.ContainsKey(sonDoc) Then
-			Dim creditorNotifyForm As New CreditorsNotificationForm(state.ManProcId, AmaState.CurrentManagerId, state.DebtorID, state.ProcedureID)
+			Dim creditorNotifyForm As New CreditorsNotificationForm(state.ManProcId, WorkspaceState.CurrentManagerId, state.DebtorID, state.ProcedureID)
 			creditorNotifyForm.Text = NotifySingleDocById(sonDoc)
 			creditorNotifyForm.ShowDialog(state.MainForm)
 			Return True
@@ -202,7 +202,7 @@ Public Class DocumentActions2
 
 	End Function
 
-	Private Shared Sub ShowFinancialAnalysisForm(ByVal state As AmaState)
+	Private Shared Sub ShowFinancialAnalysisForm(ByVal state As WorkspaceState)
 		Dim warningState = LicenseManager3.GetProcedureState(state.ManProcId)
 		Select Case warningState
 			' A warning state only shows a message and still opens the form. Only the read-only
@@ -231,7 +231,7 @@ Public Class DocumentActions2
 			If showNotIncludedInReport Then
 				ga.SendAction("Финансовый анализ ФЛ.", "Показывать требования кредиторов, не включенные в реестр", "Финансовый анализ ФЛ с требованиями кредиторов, не включенными в реестр")
 			End If
-			Dim SM As New FinancialReportGenerator(state.ManProcId, AmaState.CurrentManagerId, state.DebtorID, AmaState.CurrentManager.Id, True, data, state.MainForm)
+			Dim SM As New FinancialReportGenerator(state.ManProcId, WorkspaceState.CurrentManagerId, state.DebtorID, WorkspaceState.CurrentUser.Id, True, data, state.MainForm)
 			Dim saveProcess As New FormProgress("Генерация документа", AddressOf SM.Process)
 			saveProcess.StartPosition = FormStartPosition.CenterParent
 			' The flag is passed to Start before the progress dialog is shown. ShowDialog then
@@ -241,7 +241,7 @@ Public Class DocumentActions2
 		End If
 	End Sub
 
-	Public Shared Function TryHandleViewDocument(ByVal row As ViewDocumentsDS.ViewDocumentsRow, ByVal state As AmaState) As Boolean
+	Public Shared Function TryHandleViewDocument(ByVal row As ViewDocumentsDS.ViewDocumentsRow, ByVal state As WorkspaceState) As Boolean
 		' The row's document Guid is converted to the same numeric ids used by the lists above.
 		Dim sonDoc = CType(Util.ConvertGuidToLong(row.dd_document_id), Long)
 		If AssetsProvisionReportSonDocIds.Contains(sonDoc) Then
@@ -251,11 +251,11 @@ Public Class DocumentActions2
 		Return False
 	End Function
 
-	Private Shared Sub HandleAssetsProvisionReport(ByVal row As ViewDocumentsDS.ViewDocumentsRow, ByVal state As AmaState)
+	Private Shared Sub HandleAssetsProvisionReport(ByVal row As ViewDocumentsDS.ViewDocumentsRow, ByVal state As WorkspaceState)
 		OpenDocumentEditor(row.dd_document_id, row.action_id, state)
 	End Sub
 
-	Private Shared Sub OpenDocumentEditor(ByVal sonDoc As Guid, ByVal actionId As Guid, ByVal state As AmaState)
+	Private Shared Sub OpenDocumentEditor(ByVal sonDoc As Guid, ByVal actionId As Guid, ByVal state As WorkspaceState)
 		' With no deals recorded, the user chooses between the deals section and an editor without
 		' deals. Closing the dialog any other way opens neither.
 		If GetCountOfDealsRecords(state.ManProcId) = 0 Then
@@ -280,7 +280,7 @@ Public Class DocumentActions2
 						' has deals.
 						Dim controller As MainController = DirectCast(AMABaseController.Instance, MainController)
 						controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ViewDocumentsEditor, Nothing)
-						Using h As New ActionEditForm(state.ManProcId, actionId, sonDoc, state.MainForm, True, AmaState.CurrentManager.Id, Nothing, "")
+						Using h As New ActionEditForm(state.ManProcId, actionId, sonDoc, state.MainForm, True, WorkspaceState.CurrentUser.Id, Nothing, "")
 							If h.ShowDialog(state.MainForm) = DialogResult.OK Then
 								controller.DoCommand("Refresh")
 							End If
@@ -293,7 +293,7 @@ Public Class DocumentActions2
 			Dim myController As MainController = DirectCast(AMABaseController.Instance, MainController)
 			myController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ViewDocumentsEditor, Nothing)
 
-			Using h As New ActionEditForm(state.ManProcId, actionId, sonDoc, state.MainForm, True, AmaState.CurrentManager.Id, Nothing, "")
+			Using h As New ActionEditForm(state.ManProcId, actionId, sonDoc, state.MainForm, True, WorkspaceState.CurrentUser.Id, Nothing, "")
 				Dim dlgResult As DialogResult = DialogResult.None
 				Try
 					AddHandler h.btnOpen.Click, AddressOf OnOpenButtonClick

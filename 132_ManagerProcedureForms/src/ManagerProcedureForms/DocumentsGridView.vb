@@ -134,7 +134,7 @@ Namespace ManagerProcedureForms
 
             row.IsInfoVisible = True
             ' Guests and the archive group get no Done link.
-            row.IsDoneVisible = Not ManagerProcedureForms.AmaState.IsGuest AndAlso row.ParentGroup.Title <> "Архив неактуальных документов"
+            row.IsDoneVisible = Not CreditorClaims.WorkspaceState.IsGuest AndAlso row.ParentGroup.Title <> "Архив неактуальных документов"
             row.TextInfo = "– Свойства"
             row.TextDone = "– Сделано"
 
@@ -157,7 +157,7 @@ Namespace ManagerProcedureForms
 
             AddHandler row.ClickInfo, AddressOf images_ClickInfo
             ' Guests get no Done handler, which matches the hidden link.
-            If Not ManagerProcedureForms.AmaState.IsGuest Then AddHandler row.ClickDone, AddressOf images_ClickDone
+            If Not CreditorClaims.WorkspaceState.IsGuest Then AddHandler row.ClickDone, AddressOf images_ClickDone
 
 
         End Sub

@@ -92,7 +92,7 @@ Partial Public MustInherit Class RegistryContentView
                                                      "Указать верный счёт?" & vbNewLine, contactRow.lastname, _
                                                      DeptorAccountRow.account), "Добавление Залогового счета", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                         Dim accountBridge As New DebtorAccountBridge
-                        Dim debtorAccount = New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, Global.ManagerProcedureForms.AmaState.MaxSupportDate, accountBridge, DeptorAccount, AMAState.ManProcId, DeptorAccountRow.deptor_id, Global.ManagerProcedureForms.AmaState.CurrentManager.Id, False, False, False) With {.DebtorBankAccount = DebtorAccountHelper.GetDebtorBankAccount(DeptorAccountRow)}
+                        Dim debtorAccount = New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, Global.CreditorClaims.WorkspaceState.MaxSupportDate, accountBridge, DeptorAccount, AMAState.ManProcId, DeptorAccountRow.deptor_id, Global.CreditorClaims.WorkspaceState.CurrentUser.Id, False, False, False) With {.DebtorBankAccount = DebtorAccountHelper.GetDebtorBankAccount(DeptorAccountRow)}
                         ' Modal, so the method returns only after the account form is closed.
                         debtorAccount.ShowDialog()
                     End If

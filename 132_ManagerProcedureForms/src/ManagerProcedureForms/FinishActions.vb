@@ -212,7 +212,7 @@ Namespace ManagerProcedureForms
                     End If
                 End If
 
-                AppointmentBO.CreateAppointmentsByManProc(TSpouseFolder, tActionRows, AmaState.CurrentManager, Nothing)
+                AppointmentBO.CreateAppointmentsByManProc(TSpouseFolder, tActionRows, WorkspaceState.CurrentUser, Nothing)
 
             Catch ex As Exception
                 transaction.Rollback()

@@ -212,14 +212,14 @@ Namespace ManagerProcedureForms
 
         Public Function GetSupportIsActive() As Boolean Implements ISubsidiaryBridge.GetSupportIsActive
             ' The support state is refreshed before MaxSupportDate is read.
-            AmaState.CheckSupport()
+            WorkspaceState.CheckSupport()
             ' Whole days are compared, so support ending today still counts as active.
-            Return AmaState.MaxSupportDate.Date.CompareTo(DateTime.Now.Date) >= 0
+            Return WorkspaceState.MaxSupportDate.Date.CompareTo(DateTime.Now.Date) >= 0
         End Function
 
         Public Sub ShowActivateSupportForm() Implements ISubsidiaryBridge.ShowActivateSupportForm
             LicenseManager3.OpenRsitBuyPage()
-            AmaState.CheckSupport()
+            WorkspaceState.CheckSupport()
         End Sub
 
         Public Function GetIsTrial() As Boolean Implements ISubsidiaryBridge.GetIsTrial
@@ -262,7 +262,7 @@ Namespace ManagerProcedureForms
                                 Try
                                     Dim projectGroup = GARTARO.Data.CS.UserPermission.ProjectGroupController.Instance.GetByManProcId(manProcId, Nothing)
 
-                                    If Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
+                                    If Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
                                         Alert.Warning(Nothing, GARTARO.UserPermission.PermissionChecker.NotEnoughAccessLevel())
                                         ' Without Update permission the method leaves before
                                         ' saving, and Using still disposes the dialog.
@@ -322,8 +322,8 @@ Namespace ManagerProcedureForms
 
             transSettings.Procedures = transProcedures
             transSettings.AMAVersion = OBVEVO.Common.Settings.Instance.PRODUCT_VERSION_FULL.ToString()
-            transSettings.ManagerId = AmaState.CurrentManagerId
-            transSettings.UserId = AmaState.CurrentManager.Id
+            transSettings.ManagerId = WorkspaceState.CurrentManagerId
+            transSettings.UserId = WorkspaceState.CurrentUser.Id
             transSettings.SaveCourtDocs = False
             transSettings.GetCourtDates = False
             transSettings.AddElrolorOutcomes = False
@@ -338,7 +338,7 @@ Namespace ManagerProcedureForms
             transSettings.Procedures = transProcedures
             transSettings.Token = token
             transSettings.ContractNumber = LicenseManager2.ContractNumber
-            transSettings.ProductEdition = AmaState.ProductEdition
+            transSettings.ProductEdition = WorkspaceState.ProductEdition
             transSettings.SendKmForBidding = False
             transSettings.IsSendDebtorsDebt = False
             ' Control persons are requested only with an active subscription. Every other transfer

@@ -8,7 +8,7 @@ Public Class KommersPubBridge
     Implements IKommersPubBridge
 
     Public Function GetCurrentUserId() As Guid Implements IKommersPubBridge.GetCurrentUserId
-        Return AmaState.CurrentManager.Id
+        Return WorkspaceState.CurrentUser.Id
     End Function
 
     Public Function IsEnterprise() As Boolean Implements IKommersPubBridge.IsEnterprise

@@ -35,7 +35,7 @@ Namespace ManagerProcedureForms
             Me._debtorID = debtorID
         End Sub
 
-        Protected ReadOnly Property AMAState As AmaState
+        Protected ReadOnly Property AMAState As WorkspaceState
             Get
                 ' Re-read on every access, so license and manager values are current at each call.
                 Return CType(AMABaseController.Instance, MainController).AMAState
@@ -84,9 +84,9 @@ Namespace ManagerProcedureForms
                     reglamentID = LicenseManager2.CurrentLicense.license_id
                 End If
                 ' Access holds if either the support date or the trial date has not yet passed.
-                Dim hasReglamentAccess As Boolean = AmaState.MaxSupportDate >= DateTime.Now Or AmaState.MaxTrialDate >= DateTime.Now
-                _livingWageInfo = New LivingWageInfo(AmaState.CurrentManagerId, reglamentID, LicenseManager2.ContractNumber, AmaState.ProductEdition, hasReglamentAccess)
-                Dim livingWageModel As SubLevelResponce = _livingWageInfo.GetLivingWageInfo(bankCardNums, AmaState.CurrentManagerId)
+                Dim hasReglamentAccess As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now Or WorkspaceState.MaxTrialDate >= DateTime.Now
+                _livingWageInfo = New LivingWageInfo(WorkspaceState.CurrentManagerId, reglamentID, LicenseManager2.ContractNumber, WorkspaceState.ProductEdition, hasReglamentAccess)
+                Dim livingWageModel As SubLevelResponce = _livingWageInfo.GetLivingWageInfo(bankCardNums, WorkspaceState.CurrentManagerId)
                 ' Returns an empty string when the service returns nothing or any error occurs.
                 ' Errors are only logged.
                 If livingWageModel IsNot Nothing Then
@@ -109,9 +109,9 @@ Namespace ManagerProcedureForms
                 If LicenseManager2.CurrentLicense IsNot Nothing Then
                     reglamentID = LicenseManager2.CurrentLicense.license_id
                 End If
-                Dim hasReglamentAccess As Boolean = AmaState.MaxSupportDate >= DateTime.Now Or AmaState.MaxTrialDate >= DateTime.Now
-                _livingWageInfo = New LivingWageInfo(AmaState.CurrentManagerId, reglamentID, LicenseManager2.ContractNumber, AmaState.ProductEdition, hasReglamentAccess)
-                Dim livingWageModel As SubLevelResponce = _livingWageInfo.GetLivingWageInfo(bankCardNums, AmaState.CurrentManagerId)
+                Dim hasReglamentAccess As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now Or WorkspaceState.MaxTrialDate >= DateTime.Now
+                _livingWageInfo = New LivingWageInfo(WorkspaceState.CurrentManagerId, reglamentID, LicenseManager2.ContractNumber, WorkspaceState.ProductEdition, hasReglamentAccess)
+                Dim livingWageModel As SubLevelResponce = _livingWageInfo.GetLivingWageInfo(bankCardNums, WorkspaceState.CurrentManagerId)
                 If livingWageModel IsNot Nothing Then
                     result = livingWageModel.infant_sum
                 End If
@@ -146,7 +146,7 @@ Namespace ManagerProcedureForms
             If Not Common.Common.g_IsProPlus Then
 
                 ' Throws if no manager row exists for the current manager id.
-                Dim manager = BO.ManagerBO.GetById(AmaState.CurrentManagerId).Manager(0)
+                Dim manager = BO.ManagerBO.GetById(WorkspaceState.CurrentManagerId).Manager(0)
 
                 manager_data = New Manager_for_auth
                 manager_data.name = manager.firstname
@@ -200,14 +200,14 @@ Namespace ManagerProcedureForms
                 End If
             End If
 
-            Dim hasReglamentAccess As Boolean = AmaState.MaxSupportDate >= DateTime.Now Or AmaState.MaxTrialDate >= DateTime.Now
+            Dim hasReglamentAccess As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now Or WorkspaceState.MaxTrialDate >= DateTime.Now
 
             Dim reglamentID = ""
             If LicenseManager2.CurrentLicense IsNot Nothing Then
                 reglamentID = LicenseManager2.CurrentLicense.license_id
             End If
-            _livingWageInfo = New LivingWageInfo(AmaState.CurrentManagerId, reglamentID, LicenseManager2.ContractNumber, AmaState.ProductEdition, hasReglamentAccess)
-            Dim livingWageModel = _livingWageInfo.GetLivingWageInfo(regionName, AmaState.CurrentManagerId)
+            _livingWageInfo = New LivingWageInfo(WorkspaceState.CurrentManagerId, reglamentID, LicenseManager2.ContractNumber, WorkspaceState.ProductEdition, hasReglamentAccess)
+            Dim livingWageModel = _livingWageInfo.GetLivingWageInfo(regionName, WorkspaceState.CurrentManagerId)
             If livingWageModel IsNot Nothing Then
                 If deptor.is_employable Then
                     If livingWageModel.employable_sum IsNot Nothing Then

@@ -297,15 +297,15 @@ Public Class LivingWageRepaymentBridge
 	Public Function GetLivingWagesByRegionDic() As IDictionary(Of String, gartaro.datamart.Client.SubLevelBase) Implements IMassiveRepaymentBridge.GetLivingWagesByRegionDic
 		' The user counts as registered while either the support date or the trial date has not
 		' passed.
-		Dim isRegisterd = (AmaState.MaxSupportDate >= Date.Now) Or (AmaState.MaxTrialDate >= Date.Now)
+		Dim isRegisterd = (WorkspaceState.MaxSupportDate >= Date.Now) Or (WorkspaceState.MaxTrialDate >= Date.Now)
 		If Not isRegisterd Then
 			If Not _calculationLivingWageWarningRegister Then
 				_calculationLivingWageWarningRegister = True
 				Alert.Info(AMABaseController.Instance.View, $"Для автоматического расчета сумм выплат,{Environment.NewLine}приобретите услугу тех. поддержки.")
 			End If
 		End If
-		Dim livingWageInfo = New OBVEVO.DataExchange.LivingWage.LivingWageInfo(AmaState.CurrentManagerId, LicenseManager2.CurrentLicense.license_id,
-																										  LicenseManager2.ContractNumber, AmaState.ProductEdition, isRegisterd)
+		Dim livingWageInfo = New OBVEVO.DataExchange.LivingWage.LivingWageInfo(WorkspaceState.CurrentManagerId, LicenseManager2.CurrentLicense.license_id,
+																										  LicenseManager2.ContractNumber, WorkspaceState.ProductEdition, isRegisterd)
 		Dim result = livingWageInfo.GetLivingWageByRegions()
 		If result Is Nothing Then
 			' The credentials prompt is shown only when no data came back and the last request was

@@ -126,7 +126,7 @@ Namespace ManagerProcedureForms
 				Call OBVEVO.Data.DB.GetStatusDB()
 				' Goes to the admin form only when the database check fails and the state is not
 				' UpdateNeeded.
-				If Not OBVEVO.Data.DB.CheckDatabase() AndAlso AmaState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.UpdateNeeded Then
+				If Not OBVEVO.Data.DB.CheckDatabase() AndAlso WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.UpdateNeeded Then
 					Return StartupAction.RunFormAdmin
 				End If
 
@@ -137,28 +137,28 @@ Namespace ManagerProcedureForms
 				If OBVEVO.ServiceAdmin.AdminState.IsMoveData Then
 					Return StartupAction.RunFormAdmin
 				End If
-				Call AmaState.VerifyState()
+				Call WorkspaceState.VerifyState()
 
-				Select Case AmaState.GetStatusRegistred
+				Select Case WorkspaceState.GetStatusRegistred
 					Case OBVEVO.WorkContext.StatusRegistred.IsSupported
-						If AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
+						If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
 							Return StartupAction.Close
 						End If
 					Case OBVEVO.WorkContext.StatusRegistred.PureTrial, OBVEVO.WorkContext.StatusRegistred.PureTrialExpired
 						' For trial states, the registration dialog is offered only while the
 						' trial end date has not passed.
-						If AmaState.MaxTrialDate >= DateTime.Now AndAlso AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
+						If WorkspaceState.MaxTrialDate >= DateTime.Now AndAlso WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
 							Return StartupAction.Close
 						End If
 					Case OBVEVO.WorkContext.StatusRegistred.IsSupportedExpired, OBVEVO.WorkContext.StatusRegistred.NotSupported
-						If AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
+						If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
 							Return StartupAction.Close
 						End If
 				End Select
 
 				' Any state other than Ok, including UpdateNeeded after registration, sends the
 				' user to the admin form.
-				If AmaState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.Ok Then
+				If WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.Ok Then
 					Return StartupAction.RunFormAdmin
 				End If
 
@@ -203,7 +203,7 @@ Namespace ManagerProcedureForms
 		End Sub
 
 		Private Function CheckUpdate() As Boolean
-			If AmaState.IsLegalUpdate And AmaState.GetStatusRegistred <> OBVEVO.WorkContext.StatusRegistred.PureTrial Then
+			If WorkspaceState.IsLegalUpdate And WorkspaceState.GetStatusRegistred <> OBVEVO.WorkContext.StatusRegistred.PureTrial Then
 				If OBVEVO.ServiceAdmin.AdminController.DoUpdateDB(Me) Then
 					Return True
 				Else
@@ -312,7 +312,7 @@ Namespace ManagerProcedureForms
 
 		Private Sub ConfigureInstructionUrl(ByVal oLicense As GARTARO.ServerLicense.Models.license_response)
 
-			Interop.Instruction.InstructionUrlHelper.Edition = AmaState.ProductEdition
+			Interop.Instruction.InstructionUrlHelper.Edition = WorkspaceState.ProductEdition
 
 			Interop.Instruction.InstructionUrlHelper.Version = Settings.Instance.PRODUCT_VERSION_FULL
 
@@ -486,18 +486,18 @@ Namespace ManagerProcedureForms
 					Return
 				End If
 
-				AmaState.CurrentManager = New GARTARO.Data.CS.UserPermission.UserPermissionController(OBVEVO.Data.DB.g_Connection).GetUserById(ma.user_id)
-				OBVEVO.Data.AccessInspector.Initialise(AmaState.CurrentManager)
+				WorkspaceState.CurrentUser = New GARTARO.Data.CS.UserPermission.UserPermissionController(OBVEVO.Data.DB.g_Connection).GetUserById(ma.user_id)
+				OBVEVO.Data.AccessInspector.Initialise(WorkspaceState.CurrentUser)
 
 				' Pro+ sessions have no single current manager, so the id is Guid.Empty.
 				If Common.g_IsProPlus Then
-					AmaState.CurrentManagerId = Guid.Empty
+					WorkspaceState.CurrentManagerId = Guid.Empty
 				Else
-					AmaState.CurrentManagerId = OBVEVO.Data.DBCommon.GuidDBValue(ma, "manager_id")
+					WorkspaceState.CurrentManagerId = OBVEVO.Data.DBCommon.GuidDBValue(ma, "manager_id")
 				End If
-				AmaState.CurrentLogin = OBVEVO.Data.DBCommon.StringDBValue(ma, "login")
+				WorkspaceState.CachedTitle = OBVEVO.Data.DBCommon.StringDBValue(ma, "login")
 
-				AmaState.CurrentAccessLevel = OBVEVO.Data.DBCommon.IntDBValue(ma, "accesslevel", 0)
+				WorkspaceState.CurrentAccessLevel = OBVEVO.Data.DBCommon.IntDBValue(ma, "accesslevel", 0)
 			Catch ex2 As Exception
 				' On any failure, a lost connection gets its own message. Other errors show the
 				' exception and keep the form open.
@@ -515,7 +515,7 @@ Namespace ManagerProcedureForms
 			' The mere presence of the setting disables maintenance, whatever its value.
 			' Maintenance runs only on an open Access database with a current, non-trial licence.
 			If Configuration.ConfigurationManager.AppSettings("do-not-optimize-db-on-start") Is Nothing AndAlso
-				AmaState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.Ok AndAlso
+				WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.Ok AndAlso
 				OBVEVO.Data.DB.GConnectionType = OBVEVO.Data.DB.DBConnectionType.MSAccess AndAlso
 				Not Settings.Instance.IgnoreMaintenanceCheck AndAlso
 				CanRunMaintenance() Then
@@ -549,7 +549,7 @@ Namespace ManagerProcedureForms
 		End Function
 
 		Private Function IsDatabaseConnected() As Boolean
-			Dim paradoxDBState As OBVEVO.Data.DB.StatusDB = AmaState.GetStatusDB(True)
+			Dim paradoxDBState As OBVEVO.Data.DB.StatusDB = WorkspaceState.GetStatusDB(True)
 
 			Return (paradoxDBState = OBVEVO.Data.DB.StatusDB.Ok) OrElse
 				 (paradoxDBState = OBVEVO.Data.DB.StatusDB.NewDatabase) OrElse
@@ -558,8 +558,8 @@ Namespace ManagerProcedureForms
 
 		Private Sub OpenMainForm()
 			' Saved for the next start's auto-login.
-			Settings.Instance.ALastLogin = AmaState.CurrentLogin
-			Settings.Instance.ALastManager = AmaState.CurrentManagerId
+			Settings.Instance.ALastLogin = WorkspaceState.CachedTitle
+			Settings.Instance.ALastManager = WorkspaceState.CurrentManagerId
 			Me.Cursor = Cursors.WaitCursor
 
 			_loginUI.HideLogin()
@@ -591,10 +591,10 @@ Namespace ManagerProcedureForms
 			FLog.Info("")
 			FLog.Info("Login into the program")
 			OptLog.Info("Login into the program")
-			FLog.InfoFormat("UserName: {0}", AmaState.CurrentLogin)
-			OptLog.InfoFormat("UserName: {0}", AmaState.CurrentLogin)
+			FLog.InfoFormat("UserName: {0}", WorkspaceState.CachedTitle)
+			OptLog.InfoFormat("UserName: {0}", WorkspaceState.CachedTitle)
 
-			Dim ob As OBVEVO.Data.ManagerDS = OBVEVO.Data.BO.ManagerBO.GetById(AmaState.CurrentManagerId)
+			Dim ob As OBVEVO.Data.ManagerDS = OBVEVO.Data.BO.ManagerBO.GetById(WorkspaceState.CurrentManagerId)
 			If ob.Manager.Count > 0 Then
 				Dim ms As OBVEVO.Data.ManagerDS.ManagerRow = ob.Manager(0)
 				FLog.InfoFormat("Manager: {0} {1} {2}", ms.lastname, ms.firstname, ms.middlename)

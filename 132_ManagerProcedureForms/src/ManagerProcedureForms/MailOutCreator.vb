@@ -17,7 +17,7 @@ Public Class MailOutCreator
     Private ReadOnly _manProcId As Guid
     Private _officialContacts As ContactDS
 
-    Private ReadOnly Property CurrentState As AmaState
+    Private ReadOnly Property CurrentState As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
@@ -452,13 +452,13 @@ Public Class MailOutCreator
 
     Private Sub LogCreatedRecord(row As MailOutDS.MailOutRow)
         Dim ll As New LogsController
-        ll.AddLogsToRow(row, "Создана запись ", BuildMailOutDescription(row), AmaState.CurrentManager.Id, _manProcId)
+        ll.AddLogsToRow(row, "Создана запись ", BuildMailOutDescription(row), WorkspaceState.CurrentUser.Id, _manProcId)
         ll.SaveLogsToDB()
     End Sub
     Private Sub LogCreatedRecords(mailOutData As MailOutDS)
         Dim ll As New LogsController
         For Each row As MailOutDS.MailOutRow In mailOutData.MailOut
-            ll.AddLogsToRow(row, "Создана запись ", Me.BuildMailOutDescription(row), AmaState.CurrentManager.Id, _manProcId)
+            ll.AddLogsToRow(row, "Создана запись ", Me.BuildMailOutDescription(row), WorkspaceState.CurrentUser.Id, _manProcId)
         Next
         ll.SaveLogsToDB()
     End Sub

@@ -92,7 +92,7 @@ Namespace ManagerProcedureForms
                 End If
             End If
             Dim mDepositBridge As New DepositBridge
-            Using form As New FormAnalysisOfCompletedProcedure(mDepositBridge, ManagerProcedureForms.AmaState.CurrentManagerId, Common.g_IsProPlus)
+            Using form As New FormAnalysisOfCompletedProcedure(mDepositBridge, CreditorClaims.WorkspaceState.CurrentManagerId, Common.g_IsProPlus)
                 form.ShowDialog(AMAState.MainForm)
                 ' Statistics are sent once the modal dialog returns, whatever its result, while
                 ' the form is still undisposed.
@@ -147,7 +147,7 @@ Namespace ManagerProcedureForms
             ' registry number and INN, which requires CurrentManagerId to resolve to a row;
             ' otherwise indexing throws and callers open the URL without auth.
             If Not Common.g_IsProPlus Then
-                Dim managerRow As ManagerDS.ManagerRow = ManagerBO.GetById(ManagerProcedureForms.AmaState.CurrentManagerId).Manager(0)
+                Dim managerRow As ManagerDS.ManagerRow = ManagerBO.GetById(CreditorClaims.WorkspaceState.CurrentManagerId).Manager(0)
                 manager = New gartaro.datamart.Client.Manager_for_auth
                 manager.name = managerRow.firstname
                 manager.surname = managerRow.lastname
@@ -379,10 +379,10 @@ Namespace ManagerProcedureForms
         Private Sub ApplyCurrentProcedureSelection()
             ' Same argument order difference: GetManProcID(manager, procedure, debtor) against
             ' SelectManagerProcedure(manager, debtor, procedure).
-            If ManagerProcedureBO.GetManProcID(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, Nothing) = Guid.Empty Then
+            If ManagerProcedureBO.GetManProcID(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, Nothing) = Guid.Empty Then
                 SelectManagerProcedure(Guid.Empty, Guid.Empty, Guid.Empty, Nothing)
             Else
-                SelectManagerProcedure(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, Nothing)
+                SelectManagerProcedure(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, Nothing)
             End If
         End Sub
 
@@ -396,17 +396,17 @@ Namespace ManagerProcedureForms
             If manProcId <> Guid.Empty AndAlso Common.g_IsProPlus Then
                 Try
                     AMAState.ProjectGroup = ProjectGroupController.Instance.GetByManProcId(manProcId, connection)
-                    role = ManagerProcedureForms.AmaState.CurrentManager.UserRoles.FirstOrDefault(AddressOf IsCurrentProjectGroupUser)
+                    role = CreditorClaims.WorkspaceState.CurrentUser.UserRoles.FirstOrDefault(AddressOf IsCurrentProjectGroupUser)
                     Dim roleTitle As String = "Неизвестно"
                     If role IsNot Nothing Then
                         roleTitle = role.Role.Title
                     End If
-                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1} - {2})", ManagerProcedureForms.AmaState.CurrentManagerName, AMAState.ProjectGroup.Title, roleTitle)
+                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1} - {2})", CreditorClaims.WorkspaceState.CurrentManagerName, AMAState.ProjectGroup.Title, roleTitle)
                 Catch ex As Exception
-                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1})", ManagerProcedureForms.AmaState.CurrentManagerName, AMAState.ProjectGroup.Title)
+                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1})", CreditorClaims.WorkspaceState.CurrentManagerName, AMAState.ProjectGroup.Title)
                 End Try
             Else
-                sb.AppendFormat("Помощник арбитражного управляющего ({0})", ManagerProcedureForms.AmaState.CurrentManagerName)
+                sb.AppendFormat("Помощник арбитражного управляющего ({0})", CreditorClaims.WorkspaceState.CurrentManagerName)
             End If
             If Settings.Instance.IsLocalDB Then
                 sb.Append(" [Автономный режим]")
@@ -558,9 +558,9 @@ Namespace ManagerProcedureForms
             ' The first entry lists all active procedures with the filter a_done=0 and empty ids.
             ' Each procedure entry gets a "shortname: debtor" label and a filter on its procedure
             ' and debtor ids.
-            AMAState.CurrentProcedureList.Add(New LicenseRecord("Все активные процедуры…", ManagerProcedureForms.AmaState.CurrentManagerId, Guid.Empty, Guid.Empty, Guid.Empty, " a_done=0 "))
+            AMAState.CurrentProcedureList.Add(New LicenseRecord("Все активные процедуры…", CreditorClaims.WorkspaceState.CurrentManagerId, Guid.Empty, Guid.Empty, Guid.Empty, " a_done=0 "))
             ' Closed procedures are excluded unless the show-closed setting is on.
-            Dim mpds As ManagerProcedureDS = ManagerProcedureBO.GetByManagerIdWithOpenFilter(ManagerProcedureForms.AmaState.CurrentManagerId, Not Settings.Instance.AManagerProcedureShowClosed, Nothing)
+            Dim mpds As ManagerProcedureDS = ManagerProcedureBO.GetByManagerIdWithOpenFilter(CreditorClaims.WorkspaceState.CurrentManagerId, Not Settings.Instance.AManagerProcedureShowClosed, Nothing)
             For Each mpRow As ManagerProcedureDS.ManagerProcedureRow In mpds.ManagerProcedure
                 AMAState.CurrentProcedureList.Add(New LicenseRecord(String.Format("{1}: {0}", mpRow.d_name, mpRow.p_shortname), mpRow.manager_id, mpRow.deptor_id, mpRow.procedure_id, mpRow.manproc_id, String.Format(" procedure_id='{0}' and deptor_id='{1}' ", mpRow.procedure_id, mpRow.deptor_id)))
             Next

@@ -20,7 +20,7 @@ Partial Public Class MainController
     Public Sub ImportAccountTransactions()
         ' Вызов заставки на импорт из АБС
         If Common.g_IsProPlus AndAlso
-           Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+           Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Return
         End If
@@ -57,7 +57,7 @@ Partial Public Class MainController
     Public Sub ImportContactsFrom1C()
         'Импорт справочника контакторов из АБС
         If Common.g_IsProPlus AndAlso
-           Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+           Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Return
         End If
@@ -75,7 +75,7 @@ Partial Public Class MainController
 
     Public Sub ImportEstateFrom1C()
         If Common.g_IsProPlus AndAlso
-           Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+           Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Return
         End If
@@ -94,12 +94,12 @@ Partial Public Class MainController
     End Sub
 
     Public Sub LoadCurrentManager(Optional ByVal dbConn As System.Data.IDbConnection = Nothing)
-        Dim mds As ManagerDS = BO.ManagerBO.GetById(ManagerProcedureForms.AmaState.CurrentManagerId, dbConn)
+        Dim mds As ManagerDS = BO.ManagerBO.GetById(CreditorClaims.WorkspaceState.CurrentManagerId, dbConn)
         ' When no manager row is found, only the default male icon is set and CurrentManagerId
         ' stays unchanged.
         If mds.Manager.Any Then
             ApplyManagerRecord(mds.Manager(0))
-            ManagerProcedureForms.AmaState.CurrentManagerId = mds.Manager(0).manager_id
+            CreditorClaims.WorkspaceState.CurrentManagerId = mds.Manager(0).manager_id
         Else
             LoadDefaultManagerPhoto()
         End If
@@ -138,14 +138,14 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ChangeManager()
-        Dim addMember As New ManagerPropertiesForm(ManagerProcedureForms.AmaState.CurrentManagerId, False)
+        Dim addMember As New ManagerPropertiesForm(CreditorClaims.WorkspaceState.CurrentManagerId, False)
         If addMember.ShowDialog(AMAState.MainForm) = System.Windows.Forms.DialogResult.OK Then
             LoadCurrentManager(Nothing)
         End If
     End Sub
 
     Public Function ConfirmManagerChange() As Boolean
-        Dim addMember As New ManagerPropertiesForm(ManagerProcedureForms.AmaState.CurrentManagerId, False)
+        Dim addMember As New ManagerPropertiesForm(CreditorClaims.WorkspaceState.CurrentManagerId, False)
         If addMember.ShowDialog(AMAState.MainForm) = System.Windows.Forms.DialogResult.OK Then
             ' Returns True only on OK. The current manager is not reloaded here, unlike
             ' ChangeManager.
@@ -190,7 +190,7 @@ Partial Public Class MainController
 
     Public Sub ShowUserPermissions()
         If Common.g_IsProPlus AndAlso
-           Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AppCommands.User.ShowAll) Then
+           Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AppCommands.User.ShowAll) Then
             Alert.Warning(AMAState.MainForm, PermissionChecker.NotEnoughAccessLevel())
             Return
         End If
@@ -199,9 +199,9 @@ Partial Public Class MainController
             ' get the simple dialog below.
             Dim uperm As Guid = Guid.Empty
             If Not Common.g_IsProPlus Then
-                uperm = ManagerProcedureForms.AmaState.CurrentManagerId
+                uperm = CreditorClaims.WorkspaceState.CurrentManagerId
             End If
-            Using usf = New GARTARO.Data.CS.UserPermission.Forms.FormUserListEnterprise(DB.g_Connection, ManagerProcedureForms.AmaState.CurrentManager, uperm, Common.g_IsProPlus)
+            Using usf = New GARTARO.Data.CS.UserPermission.Forms.FormUserListEnterprise(DB.g_Connection, CreditorClaims.WorkspaceState.CurrentUser, uperm, Common.g_IsProPlus)
                 Try
                     AddHandler usf.ChangedUserRoleProjectGroups, AddressOf SendUserRoleStatistic
                     usf.ShowDialog()
@@ -286,7 +286,7 @@ Partial Public Class MainController
     ''' <remarks></remarks>
     Public Sub ReturnToMainDatabase()
         'Состояние связи с базой отсутствует
-        If IsNothing(ManagerProcedureForms.AmaState.DBMasterVersion.Version) Then
+        If IsNothing(CreditorClaims.WorkspaceState.DBMasterVersion.Version) Then
             Alert.Warning(AMAState.MainForm, "Основная база повреждена")
             Return
         End If
@@ -353,7 +353,7 @@ Partial Public Class MainController
     Public Sub SyncOfflineDatabase()
         'Проверям есть ли связь с базой
         If CheckMainDatabaseAccess() Then
-            If IsNothing(ManagerProcedureForms.AmaState.DBMasterVersion.Version) Then
+            If IsNothing(CreditorClaims.WorkspaceState.DBMasterVersion.Version) Then
                 Alert.Warning(AMAState.MainForm, "Основная база повреждена")
                 Return
             End If
@@ -406,7 +406,7 @@ Partial Public Class MainController
 
     Public Function CompareDbVersions() As Boolean
         SyncLock Me
-            Return ManagerProcedureForms.AmaState.ConnectedDBVersion.Version = ManagerProcedureForms.AmaState.DBMasterVersion.Version
+            Return CreditorClaims.WorkspaceState.ConnectedDBVersion.Version = CreditorClaims.WorkspaceState.DBMasterVersion.Version
         End SyncLock
     End Function
 
@@ -451,7 +451,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowProcedureSettings()
-        Dim frmRules As New ProcedureSettingsForm(AMAState.ManProcId, ManagerProcedureForms.AmaState.CurrentManagerId)
+        Dim frmRules As New ProcedureSettingsForm(AMAState.ManProcId, CreditorClaims.WorkspaceState.CurrentManagerId)
         frmRules.ShowDialog()
         'Обновляем всё
         Me.DoCommand("Refresh")
@@ -480,12 +480,12 @@ Partial Public Class MainController
     Public Sub ShowUserProfile2()
         If Common.g_IsProPlus Then
             Dim upc As New GARTARO.Data.CS.UserPermission.UserPermissionController(DB.g_Connection)
-            upc.ShowUserProfile(ManagerProcedureForms.AmaState.CurrentManager)
+            upc.ShowUserProfile(CreditorClaims.WorkspaceState.CurrentUser)
             ' ProPlus shows the profile through the permission controller and stops here.
             Return
 
         End If
-        Dim frm As New UserProfileForm(ManagerProcedureForms.AmaState.CurrentManager.Id, True)
+        Dim frm As New UserProfileForm(CreditorClaims.WorkspaceState.CurrentUser.Id, True)
         frm.ShowDialog(AMAState.MainForm)
     End Sub
 
@@ -533,7 +533,7 @@ Partial Public Class MainController
     Public Sub ExportProcedureReport()
         'Проверки для пользователя проверяющего право на экспорт
         If Common.g_IsProPlus AndAlso
-           Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+           Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Return
         End If
@@ -548,7 +548,7 @@ Partial Public Class MainController
         Dim mpd = BO.ManagerProcedureBO.GetByDeptorProcId(AMAState.DebtorID, AMAState.ProcedureID)
         ' The export form opens only if a procedure exists for the current debtor and procedure.
         If mpd.ManagerProcedure.Count > 0 Then
-            Dim fp As New FormExportProcedure(DeptorBO.GetDeptorName(AMAState.DebtorID, Nothing, Nothing), mpd.ManagerProcedure(0).p_shortname, mpd.ManagerProcedure(0).manproc_id, AMAState.DebtorID, mpd.ManagerProcedure(0).manager_id, AMAState.ProcedureID, ManagerProcedureForms.AmaState.DBMasterVersion.Version.ToString())
+            Dim fp As New FormExportProcedure(DeptorBO.GetDeptorName(AMAState.DebtorID, Nothing, Nothing), mpd.ManagerProcedure(0).p_shortname, mpd.ManagerProcedure(0).manproc_id, AMAState.DebtorID, mpd.ManagerProcedure(0).manager_id, AMAState.ProcedureID, CreditorClaims.WorkspaceState.DBMasterVersion.Version.ToString())
             fp.ShowDialog()
         End If
     End Sub

@@ -25,35 +25,35 @@ Partial Public Class MainController
         ' The rights check runs only in the ПРО+ edition, and other editions go straight to
         ' sending. When the check fails, neither the message nor the statistic is sent. The
         ' methods below follow the same pattern.
-        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.DoElrolorActPersonSubsidiaryMessage(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+		Elrolor.DoElrolorActPersonSubsidiaryMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		' The statistic is recorded only after the Elrolor call returns.
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
     Public Sub SendSatisfactionApplications()
-        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.SatisfactionApplications(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+		Elrolor.SatisfactionApplications(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
     Public Sub SendCreditorChoiceRightMessage()
-        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.DoElrolorCreditorChoiceRightSubsidiaryMessage(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+		Elrolor.DoElrolorCreditorChoiceRightSubsidiaryMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
     Public Sub SendPropertyInventoryResult()
-        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -63,48 +63,48 @@ Partial Public Class MainController
             Alert.Warning(Nothing, "Сообщение о результатах инвентаризации НЕ реализовано для процедуры Реализация имущества")
             Exit Sub
         End If
-        Elrolor.DoElrolorPropertyInventoryResultMessage(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+        Elrolor.DoElrolorPropertyInventoryResultMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
         DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
     End Sub
 
     Public Sub SendProcedureCompletionMessage()
-        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.DoElrolorCompletionOfProceduresMessage(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+		Elrolor.DoElrolorCompletionOfProceduresMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
     Public Sub SendTerminationOfProceedings()
-        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.DoEfrsbOnTerminationOfProceedings(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+		Elrolor.DoEfrsbOnTerminationOfProceedings(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
     Public Sub SendCollectionNotice()
-        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.NoticeOfCollectionFromArbitrationManager(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+		Elrolor.NoticeOfCollectionFromArbitrationManager(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
     Public Sub SendIllegalManagerActionsMessage()
-        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.ServiceIllegalArbitrationManagerActions(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+		Elrolor.ServiceIllegalArbitrationManagerActions(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
     Public Sub SendLiberationOrDismissalMessage()
-        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+        If Common.g_IsProPlus AndAlso Not (PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -119,11 +119,11 @@ Partial Public Class MainController
 
 			Case FormCustomDialog.CustomDialogResults.Button1
 
-				Elrolor.DoEfrsbLiberationOrDismissalAuMessage(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID,
+				Elrolor.DoEfrsbLiberationOrDismissalAuMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID,
 					AMAState.MainForm, True)
 			Case FormCustomDialog.CustomDialogResults.Button2
 
-				Elrolor.DoEfrsbLiberationOrDismissalAuMessage(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID,
+				Elrolor.DoEfrsbLiberationOrDismissalAuMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID,
 					AMAState.MainForm, False)
 			' Any other result, such as closing the dialog, leaves without sending a message or a
 			' statistic.

@@ -29,7 +29,7 @@ Partial Public Class MainController
         ' window.
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -81,7 +81,7 @@ Partial Public Class MainController
     Public Sub ImportInventoryFile()
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -122,7 +122,7 @@ Partial Public Class MainController
     Public Sub ImportCreditors()
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -149,7 +149,7 @@ Partial Public Class MainController
     Private Sub ImportAccountTransactions2()
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -168,7 +168,7 @@ Partial Public Class MainController
     Private Sub ImportBankStatement()
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -186,7 +186,7 @@ Partial Public Class MainController
 
         Dim bridge = New ContactLookupBridge()
         DoSendStatisticToDatamart(DMStatisticSections.sImportingBankExtract, Nothing)
-        Dim formLoading = New GARTARO.Data.CS.ImportBankStatement.Forms.FormLoadingBankStatement(Global.ManagerProcedureForms.AmaState.CurrentManager.Id, AMAState.ManProcId, DB.g_Connection, bridge)
+        Dim formLoading = New GARTARO.Data.CS.ImportBankStatement.Forms.FormLoadingBankStatement(Global.CreditorClaims.WorkspaceState.CurrentUser.Id, AMAState.ManProcId, DB.g_Connection, bridge)
         formLoading.StartPosition = FormStartPosition.CenterParent
         Dim screenName As String = "Импорт банковской выписки"
         Dim gaManager = New GoogleAnalytics
@@ -206,7 +206,7 @@ Partial Public Class MainController
         Dim sendToImportContacts As ImportFromExcel
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -222,7 +222,7 @@ Partial Public Class MainController
         Dim sendToImportKM As ImportFromExcel
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -239,7 +239,7 @@ Partial Public Class MainController
         Dim sendToImportNDS As ImportFromExcel
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -256,7 +256,7 @@ Partial Public Class MainController
         Dim sendToImportCash As ImportFromExcel
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -274,7 +274,7 @@ Partial Public Class MainController
         Dim sendToImportDebts As ImportFromExcel
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -294,7 +294,7 @@ Partial Public Class MainController
     Public Sub ImportProcedure()
         If Common.g_IsProPlus Then
             Dim controlHandle As IWin32Window = Nothing
-            If Not PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+            If Not PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(controlHandle, PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -302,10 +302,10 @@ Partial Public Class MainController
         Dim manager As ManagerDS
         ' With no current manager and exactly one manager in the database, that manager becomes
         ' current, so a single-user setup needs no manager choice.
-        If Global.ManagerProcedureForms.AmaState.CurrentManagerId = Guid.Empty AndAlso BO.ManagerBO.GetAll(Nothing).Manager.Count = 1 Then
-            Global.ManagerProcedureForms.AmaState.CurrentManagerId = BO.ManagerBO.GetAll(Nothing).Manager(0).manager_id
+        If Global.CreditorClaims.WorkspaceState.CurrentManagerId = Guid.Empty AndAlso BO.ManagerBO.GetAll(Nothing).Manager.Count = 1 Then
+            Global.CreditorClaims.WorkspaceState.CurrentManagerId = BO.ManagerBO.GetAll(Nothing).Manager(0).manager_id
         End If
-        manager = BO.ManagerBO.GetById(Global.ManagerProcedureForms.AmaState.CurrentManagerId)
+        manager = BO.ManagerBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId)
         ' When the current manager id finds no record, nothing happens and no message is shown.
         If manager.Manager.Count > 0 Then
             Dim managerName As String = String.Format("{0} {1} {2}", _
@@ -321,9 +321,9 @@ Partial Public Class MainController
             Dim form As FormImportProcedure
             form = New FormImportProcedure( _
                 AMAState.DebtorID, _
-                Global.ManagerProcedureForms.AmaState.CurrentManagerId, _
-                Global.ManagerProcedureForms.AmaState.DBMasterVersion.Version.ToString, _
-                Global.ManagerProcedureForms.AmaState.CurrentManager, _
+                Global.CreditorClaims.WorkspaceState.CurrentManagerId, _
+                Global.CreditorClaims.WorkspaceState.DBMasterVersion.Version.ToString, _
+                Global.CreditorClaims.WorkspaceState.CurrentUser, _
                 managerName, _
                 previewAppVersion, _
                 previewDbVersion, _
@@ -349,7 +349,7 @@ Partial Public Class MainController
                 ' application version equals the current one are dropped, the rest are sorted
                 ' newest first, and the newest is skipped. With 5.3, 5.2 and 5.1 left, 5.2 is
                 ' used. First throws when fewer than two releases remain after filtering.
-                _previewVersionRelease = (From rel In Global.ManagerProcedureForms.AmaState.nkr()
+                _previewVersionRelease = (From rel In Global.CreditorClaims.WorkspaceState.nkr()
                      Where rel.APPVersion.Version <> g_CurrentDBApplication?.Version
                      Order By rel.APPVersion.Version Descending, rel.DBVersion.Version Descending
                      Skip 1
@@ -372,10 +372,10 @@ Partial Public Class MainController
             Return
         End If
         'проверяем существует ли такой должник
-        If BO.ManagerProcedureBO.GetById(Global.ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID).ManagerProcedure.Count <= 0 Then
+        If BO.ManagerProcedureBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID).ManagerProcedure.Count <= 0 Then
             Return
         End If
-        Dim folderPath As String = BO.FileStorageBO.GetProcedureFolderPath(Global.ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, Nothing)
+        Dim folderPath As String = BO.FileStorageBO.GetProcedureFolderPath(Global.CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, Nothing)
         ' The folder is created on first use, so Explorer always gets an existing path.
         If Not System.IO.Directory.Exists(folderPath) Then
             System.IO.Directory.CreateDirectory(folderPath)
@@ -529,7 +529,7 @@ Partial Public Class MainController
         Dim manProcId As Guid = AMAState.ManProcId
         ' With no procedure selected, the form is not opened.
         If Not manProcId.Equals(Guid.Empty) Then
-            Dim formMailOut = New MailOutProps.MailOutPropsForm(AMAState.ManProcId, Guid.Empty, Global.ManagerProcedureForms.AmaState.CurrentManager.Id, Guid.Empty, False)
+            Dim formMailOut = New MailOutProps.MailOutPropsForm(AMAState.ManProcId, Guid.Empty, Global.CreditorClaims.WorkspaceState.CurrentUser.Id, Guid.Empty, False)
             ' The view is refreshed only when the form returns OK.
             If formMailOut.ShowDialog(AMAState.MainForm) = DialogResult.OK Then
                 Instance.DoCommand("Refresh")
@@ -590,7 +590,7 @@ Partial Public Class MainController
 
             ' The claim edit dialog opens only when the form added at least one claim and the
             ' user's open_create_form_claim_cur flag is off. Only the first added claim is opened.
-            If CreditorClaimDataTable.CreditorClaim.Count > 0 AndAlso Not BO.UserBO.GetById(Global.ManagerProcedureForms.AmaState.CurrentManager.Id).User(0).open_create_form_claim_cur Then
+            If CreditorClaimDataTable.CreditorClaim.Count > 0 AndAlso Not BO.UserBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentUser.Id).User(0).open_create_form_claim_cur Then
                 Dim claimDialog = New ClaimEditDialog(CreditorClaimDataTable.CreditorClaim(0), AMAState.ManProcId, False)
                 claimDialog.ShowDialog()
             End If
@@ -604,7 +604,7 @@ Partial Public Class MainController
             ' The handler is attached only for the time the list is open and is detached in
             ' Finally, whether or not the list throws.
             AddHandler controllerBase.ProjectGroupAdded, AddressOf OnProjectGroupAdded
-            controllerBase.ShowProjectGroupList(Global.ManagerProcedureForms.AmaState.CurrentManager)
+            controllerBase.ShowProjectGroupList(Global.CreditorClaims.WorkspaceState.CurrentUser)
         Catch ex As Exception
             ' The error is logged and not rethrown, so the roles below are still reloaded.
             _logger.Error("Произошла ошибка при открытии формы со списком рабочих групп")
@@ -613,7 +613,7 @@ Partial Public Class MainController
         End Try
         ' Roles are read again after the list closes, so the current manager's roles come from the
         ' state left by the list.
-        Global.ManagerProcedureForms.AmaState.CurrentManager.UserRoles = controllerBase.GetProjectGroupRoles(Global.ManagerProcedureForms.AmaState.CurrentManager)
+        Global.CreditorClaims.WorkspaceState.CurrentUser.UserRoles = controllerBase.GetProjectGroupRoles(Global.CreditorClaims.WorkspaceState.CurrentUser)
     End Sub
 
     Private Sub OnProjectGroupAdded()

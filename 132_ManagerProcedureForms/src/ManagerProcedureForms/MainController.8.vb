@@ -32,7 +32,7 @@ Partial Public Class MainController
         If valvinia.[mod].rmyf.binded.[Module].m_Зарегистрировать_Exception Is Nothing Then
             valvinia.[mod].rmyf.binded.[Module].m_Зарегистрировать_Exception = AddressOf OpenDocumentWithCode
         End If
-        Открыть_форму_работы_с_банковскими_выписками_модально(AMAState.MainForm, DB.g_Connection.ConnectionString, ManagerProcedureForms.AmaState.CurrentManager.Id, AMAState.ManProcId, bankStatementBridge)
+        Открыть_форму_работы_с_банковскими_выписками_модально(AMAState.MainForm, DB.g_Connection.ConnectionString, CreditorClaims.WorkspaceState.CurrentUser.Id, AMAState.ManProcId, bankStatementBridge)
 
         ' The refresh runs after the modal dialog closes, so changes made in it are shown.
         DoCommand("Refresh")
@@ -40,7 +40,7 @@ Partial Public Class MainController
 
     Public Sub SendArchiveToBank()
         ' With expired support, only a notice is shown. No archive is sent and no refresh follows.
-        If ManagerProcedureForms.AmaState.MaxSupportDate < Date.Now Then
+        If CreditorClaims.WorkspaceState.MaxSupportDate < Date.Now Then
             Using form As New InactiveSupportForm()
                 form.ShowDialog(AMAState.MainForm)
             End Using

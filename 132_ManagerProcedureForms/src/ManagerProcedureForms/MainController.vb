@@ -21,10 +21,10 @@ Namespace ManagerProcedureForms
 		Private _procedureCache As OBVEVO.Data.ProcedureDS = Nothing
 
 		Private WithEvents xTimer As New Windows.Forms.Timer()
-		Public ReadOnly Property AMAState As ManagerProcedureForms.AmaState
+		Public ReadOnly Property AMAState As CreditorClaims.WorkspaceState
 			Get
-				' CType throws if the view's State is not an AmaState.
-				Return CType(Me.View.State, ManagerProcedureForms.AmaState)
+				' CType throws if the view's State is not an WorkspaceState.
+				Return CType(Me.View.State, CreditorClaims.WorkspaceState)
 			End Get
 		End Property
 
@@ -36,7 +36,7 @@ Namespace ManagerProcedureForms
 		End Sub
 
 		Public Function IsCommandPermitted(ByVal sonDoc As String) As Boolean
-			Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, sonDoc)
+			Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, sonDoc)
 		End Function
 
 		''' <summary>
@@ -138,12 +138,12 @@ Namespace ManagerProcedureForms
 				Case "AssemblyDevelopers"
 					isEnabled = CanShowDebtorsMeeting(Commands)
 				Case "ManagerSettings"
-					isEnabled = ManagerProcedureForms.AmaState.CurrentManagerId <> Guid.Empty
+					isEnabled = CreditorClaims.WorkspaceState.CurrentManagerId <> Guid.Empty
 				Case AppCommands.User.ShowAll, "ServiceLicenceManager"
 					If usePermissionCheck Then
-						isEnabled = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AppCommands.User.ShowAll)
+						isEnabled = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AppCommands.User.ShowAll)
 					Else
-						isEnabled = ManagerProcedureForms.AmaState.IsAdmin
+						isEnabled = CreditorClaims.WorkspaceState.IsAdmin
 					End If
 				Case "AccountTransaction1CImport"
 					isEnabled = AMAState.IsProcedureSelected
@@ -154,7 +154,7 @@ Namespace ManagerProcedureForms
 				Case AppMenuCommands.Import.UniversalFromExcel.MassaObject, AppMenuCommands.Import.UniversalFromExcel.MassaNDS, AppMenuCommands.Import.UniversalFromExcel.MassaCash, AppMenuCommands.Import.UniversalFromExcel.MassaDeptorsDebt, AppMenuCommands.Import.UniversalFromExcel.Contacts, AppMenuCommands.Import.UniversalFromExcel.IncomeOutcome, AppMenuCommands.Import.StandartForms.MassaObject, AppMenuCommands.Import.StandartForms.Creditors
 					isEnabled = Not isImportLocked
 				Case "ServiceImportAssets", "ServiceImportCreditorExcel", "ServiceExportProcedure", "ServiceExportReportXML", "ServiceExportReportXMLN"
-					isEnabled = (Not ManagerProcedureForms.AmaState.IsGuest) AndAlso AMAState.IsProcedureSelected
+					isEnabled = (Not CreditorClaims.WorkspaceState.IsGuest) AndAlso AMAState.IsProcedureSelected
 				Case "ImportFrom1CCommand"
 					isEnabled = Not isImportLocked
 				Case "ServiceElrolorAssembly"
@@ -170,58 +170,58 @@ Namespace ManagerProcedureForms
 				Case "ServiceElrolorCommAssemblyResult"
 					isEnabled = AMAState.IsDebtorProcedureSelected
 				Case "ServiceElrolorWorkerAssembly"
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected
 				Case "ServiceElrolorWorkerAssemblyResult"
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected
 				Case "ServiceElrolorBuilderAssembly"
 					' Requires a current manager and a selected procedure. Excludes observation,
 					' debt restructuring, property sale and simplified property sale.
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsSimpleAMA AndAlso Not IsBankruptProcedureLiberationAU
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsSimpleAMA AndAlso Not IsBankruptProcedureLiberationAU
 				Case "ServiceElrolorBuilderAssemblyResult"
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsSimpleAMA AndAlso Not IsBankruptProcedureLiberationAU
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsSimpleAMA AndAlso Not IsBankruptProcedureLiberationAU
 				Case "ServiceElrolorProcedureExtension"
 					' The If gives False when no manager is current, so this matches the AndAlso
 					' form used in the other cases.
-					isEnabled = If(Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId, False, AMAState.IsProcedureSelected) AndAlso IsAMA
+					isEnabled = If(Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId, False, AMAState.IsProcedureSelected) AndAlso IsAMA
 				Case "ServiceElrolorAppraiserReport"
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsSimpleAMA AndAlso Not IsBankruptProcedureLiberationAU
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsSimpleAMA AndAlso Not IsBankruptProcedureLiberationAU
 				Case "ServiceElrolorDeliberateBankruptcy"
 					' True for property sale, debt restructuring or simplified property sale, once
 					' a manager is current and a procedure is selected.
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso If(IsBankruptProcedureMarkedtoDelete OrElse IsBankruptProcedure, True, IsBankruptProcedureLiberationAU)
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso If(IsBankruptProcedureMarkedtoDelete OrElse IsBankruptProcedure, True, IsBankruptProcedureLiberationAU)
 				Case "ServiceElrolorFailureToApplyRulesOnExemption"
 					' Same as above, but only property sale and simplified property sale qualify.
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso If(IsBankruptProcedureMarkedtoDelete, True, IsBankruptProcedureLiberationAU)
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso If(IsBankruptProcedureMarkedtoDelete, True, IsBankruptProcedureLiberationAU)
 				Case "ServiceElrolorDeclarationPersonSubsidiary"
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsNumberAndDocument AndAlso Not IsBankruptProcedureLiberationAU
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsNumberAndDocument AndAlso Not IsBankruptProcedureLiberationAU
 				Case "ServiceElrolorActPersonSubsidiary"
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsNumberAndDocument AndAlso Not IsBankruptProcedureLiberationAU
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsNumberAndDocument AndAlso Not IsBankruptProcedureLiberationAU
 				Case "ServiceElrolorCreditorChoiceRightSubsidiary"
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsNumberAndDocument AndAlso Not IsBankruptProcedureLiberationAU
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso IsNumberAndDocument AndAlso Not IsBankruptProcedureLiberationAU
 				Case "ServiceElrolorPropertyInventoryResult"
-					isEnabled = If(Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId, False, AMAState.IsProcedureSelected) AndAlso hasInventory
+					isEnabled = If(Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId, False, AMAState.IsProcedureSelected) AndAlso hasInventory
 				Case "ServiceElrolorCompletionOfProcedures"
 					' IsCreditor covers external management, competitive proceedings, property
 					' sale and debt restructuring. The simplified property sale is added here.
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso If(IsCreditor, True, IsBankruptProcedureLiberationAU)
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected AndAlso If(IsCreditor, True, IsBankruptProcedureLiberationAU)
 				Case "ServiceElrolorOnTerminationOfProceedings"
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelected
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelected
 				Case "ServiceElrolorAboutLiberationAU"
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelect
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelect
 				Case "ServiceEFRSBFinalReport"
-					isEnabled = Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId AndAlso AMAState.IsProcedureSelect AndAlso Not isFinancialRecovery
+					isEnabled = Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId AndAlso AMAState.IsProcedureSelect AndAlso Not isFinancialRecovery
 				Case "ServiceArbitrActOfWebsite", "ServiceCourtDocuments"
 					isEnabled = AMAState.IsDebtorProcedureSelected
 				Case AppMenuCommands.Export.Procedure
 					If isImportLocked Then
 						isEnabled = False
 					Else
-						isEnabled = (Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId) AndAlso Not ManagerProcedureForms.AmaState.IsGuest AndAlso AMAState.IsProcedureSelected
+						isEnabled = (Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId) AndAlso Not CreditorClaims.WorkspaceState.IsGuest AndAlso AMAState.IsProcedureSelected
 					End If
 				Case AppMenuCommands.Import.Procedure
 					' OrElse skips the database query when a manager is already current. Otherwise
 					' the command stays available as long as at least one manager is stored.
-					isEnabled = (Not Guid.Empty = ManagerProcedureForms.AmaState.CurrentManagerId) OrElse ManagerBO.GetAll(Nothing).Manager.Count > 0
+					isEnabled = (Not Guid.Empty = CreditorClaims.WorkspaceState.CurrentManagerId) OrElse ManagerBO.GetAll(Nothing).Manager.Count > 0
 				Case AppMenuCommands.Import.StandartForms.Creditors
 					isEnabled = usePermissionCheck Or canImportCreditors
 				Case "ServiceElrolorNewMessage"
@@ -236,7 +236,7 @@ Namespace ManagerProcedureForms
 				Case "OpenDatamart", "ServiceLivingWage"
 					' Disabled in both trial states: the running trial and the expired one. Any
 					' other registration status enables it.
-					isEnabled = ManagerProcedureForms.AmaState.GetStatusRegistred <> OBVEVO.WorkContext.StatusRegistred.PureTrial AndAlso ManagerProcedureForms.AmaState.GetStatusRegistred <> OBVEVO.WorkContext.StatusRegistred.PureTrialExpired
+					isEnabled = CreditorClaims.WorkspaceState.GetStatusRegistred <> OBVEVO.WorkContext.StatusRegistred.PureTrial AndAlso CreditorClaims.WorkspaceState.GetStatusRegistred <> OBVEVO.WorkContext.StatusRegistred.PureTrialExpired
 				Case Else
 					' Unknown command names go to the base controller, and its answer is returned
 					' directly.

@@ -25,15 +25,15 @@ Partial Public Class MainController
     ''' CommonEmployer.Create right. Without Pro Plus no right is checked.
     ''' </summary>
     Public Sub AuthorizeElrolorAccount()
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
         Else
             ' An empty manager id means the procedure has not been registered yet, so the login is
             ' not opened.
-            If ManagerProcedureForms.AmaState.CurrentManagerId = Guid.Empty Then
+            If CreditorClaims.WorkspaceState.CurrentManagerId = Guid.Empty Then
                 Alert.Info(Nothing, "Для работы с личным кабинетом ЕФРСБ необходимо зарегистрировать процедуру")
             Else
-                OBVEVO.Interop.Elrolor.ElrolorAuth(ManagerProcedureForms.AmaState.CurrentManagerId)
+                OBVEVO.Interop.Elrolor.ElrolorAuth(CreditorClaims.WorkspaceState.CurrentManagerId)
             End If
         End If
 
@@ -46,7 +46,7 @@ Partial Public Class MainController
 
         ' Every public entry point in this file repeats this gate. Only Pro Plus checks the right,
         ' and a refusal ends the call before any data is read or statistics are recorded.
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -64,7 +64,7 @@ Partial Public Class MainController
         End If
 
         Dim meetingAdapter = New CreditorMeeting.AssemblyAdapter(documentDS)
-        CreditorMeeting.ElrolorMeetingMessages.AssemblyMessage2(meetingAdapter, ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
+        CreditorMeeting.ElrolorMeetingMessages.AssemblyMessage2(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
 
         ' Recorded unconditionally once the message routine returns.
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
@@ -77,7 +77,7 @@ Partial Public Class MainController
                                        Optional prepareSetting As FormFedresursMessagePrepare.FormFedresursMessagePrepareSetting = Nothing,
                                        Optional owner As IWin32Window = Nothing)
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -152,7 +152,7 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub SendElrolorMessage()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -160,7 +160,7 @@ Partial Public Class MainController
         ' The procedure id itself is compared here, not its parent as in PrepareFedresursMessage.
         If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
             Dim documentSD As ManagerProcedureDS
-            documentSD = BO.ManagerProcedureBO.GetById(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID)
+            documentSD = BO.ManagerProcedureBO.GetById(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID)
             ' Row 0 is read without a count check. The message is posted whether or not a date was
             ' entered.
             If documentSD.ManagerProcedure(0).Isnext_session_dateNull Then
@@ -176,7 +176,7 @@ Partial Public Class MainController
         End If
 
         ' Posting and statistics run on every path past the permission check.
-        OBVEVO.Interop.Elrolor.PostElrolorMessage2(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
+        OBVEVO.Interop.Elrolor.PostElrolorMessage2(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 
@@ -187,12 +187,12 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub CreateNewDebtor()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
 
-        OBVEVO.Interop.Elrolor.CreateNewDeptor(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.DebtorID, Me.AMAState.ProcedureID)
+        OBVEVO.Interop.Elrolor.CreateNewDeptor(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.DebtorID, Me.AMAState.ProcedureID)
 
     End Sub
 
@@ -202,7 +202,7 @@ Partial Public Class MainController
     ''' is recorded.
     ''' </summary>
     Public Sub ShowTradesSubmissionHelp()
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -217,7 +217,7 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub ShowRequirementReceiptHelp()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -233,7 +233,7 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub ShowClaimInclusionHelp()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -247,7 +247,7 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub SendCreditorMeetingResult()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -271,7 +271,7 @@ Partial Public Class MainController
         End If
 
         ' Statistics are recorded only on this path.
-        CreditorMeeting.ElrolorMeetingMessages.AssemlbyResultMessage2(meetingAdapter, ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
+        CreditorMeeting.ElrolorMeetingMessages.AssemlbyResultMessage2(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 
     End Sub
@@ -281,7 +281,7 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub SendCommitteeResult()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -296,7 +296,7 @@ Partial Public Class MainController
                 Alert.Info(Me.AMAState.MainForm, "Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее " & _
                                                  "заседание комитета кредиторов имело статуc ""Проведено"" или ""Не состоялось""")
             Else
-                CreditorMeeting.ElrolorMeetingMessages.CommAssemblyResultMessage(meetingAdapter, ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
+                CreditorMeeting.ElrolorMeetingMessages.CommAssemblyResultMessage(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
             End If
 
         Else
@@ -315,7 +315,7 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub SendCommitteeMessage()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -328,7 +328,7 @@ Partial Public Class MainController
         End If
 
         Dim meetingAdapter = New CreditorMeeting.AssemblyAdapter(documentDS)
-        CreditorMeeting.ElrolorMeetingMessages.CommAssemblyMessage(meetingAdapter, ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
+        CreditorMeeting.ElrolorMeetingMessages.CommAssemblyMessage(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
     End Sub
@@ -339,7 +339,7 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub SendWorkerAssemblyMessage()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -352,7 +352,7 @@ Partial Public Class MainController
         End If
 
         Dim meetingAdapter = New CreditorMeeting.AssemblyAdapter(documentDS)
-        CreditorMeeting.ElrolorMeetingMessages.WorkerAssemblyMessage(meetingAdapter, ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
+        CreditorMeeting.ElrolorMeetingMessages.WorkerAssemblyMessage(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 
@@ -364,7 +364,7 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub SendWorkerAssemblyResult()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -378,7 +378,7 @@ Partial Public Class MainController
                 Alert.Info(Me.AMAState.MainForm, "Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее " & _
                                                  "собрание работников имело статуc ""Проведено"" или ""Не состоялось""")
             Else
-                CreditorMeeting.ElrolorMeetingMessages.WorkerAssemblyResultMessage(meetingAdapter, ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
+                CreditorMeeting.ElrolorMeetingMessages.WorkerAssemblyResultMessage(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
             End If
 
         Else
@@ -395,7 +395,7 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub SendBuilderAssemblyMessage()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -408,7 +408,7 @@ Partial Public Class MainController
         End If
 
         Dim meetingAdapter = New CreditorMeeting.AssemblyAdapter(documentDS)
-        CreditorMeeting.ElrolorMeetingMessages.BuilderAssemblyMessage(meetingAdapter, ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
+        CreditorMeeting.ElrolorMeetingMessages.BuilderAssemblyMessage(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 
@@ -420,7 +420,7 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub SendBuilderAssemblyResult()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
@@ -434,7 +434,7 @@ Partial Public Class MainController
                 Alert.Info(Me.AMAState.MainForm, "Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее " & _
                                                  "собрание участников строительства имело статуc ""Проведено"" или ""Не состоялось""")
             Else
-                CreditorMeeting.ElrolorMeetingMessages.BuilderAssemblyResultMessage(meetingAdapter, ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
+                CreditorMeeting.ElrolorMeetingMessages.BuilderAssemblyResultMessage(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
             End If
 
         Else
@@ -453,12 +453,12 @@ Partial Public Class MainController
     ''' </summary>
     Public Sub SendProcedureExtensionMessage()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
 
-        OBVEVO.Interop.Elrolor.ElrolorProcedureExtensionMessage(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
+        OBVEVO.Interop.Elrolor.ElrolorProcedureExtensionMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 
@@ -466,12 +466,12 @@ Partial Public Class MainController
 
     Public Sub SendStatementMessage()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
 
-        OBVEVO.Interop.Elrolor.ElrolorStatementAUMessage(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
+        OBVEVO.Interop.Elrolor.ElrolorStatementAUMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 
@@ -479,12 +479,12 @@ Partial Public Class MainController
 
     Public Sub SendAppraiserReport()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
 
-        OBVEVO.Interop.Elrolor.ElrolorAppraiserReportMessage(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
+        OBVEVO.Interop.Elrolor.ElrolorAppraiserReportMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 
@@ -492,12 +492,12 @@ Partial Public Class MainController
 
     Public Sub SendDeliberateBankruptcyMessage()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
 
-        OBVEVO.Interop.Elrolor.ElrolorDeliberateBankruptcyMessage(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
+        OBVEVO.Interop.Elrolor.ElrolorDeliberateBankruptcyMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 
@@ -505,12 +505,12 @@ Partial Public Class MainController
 
     Public Sub SendExemptionRulesFailure()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
 
-        OBVEVO.Interop.Elrolor.ElrolorFailureToApplyRulesOnExemptionMessage(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
+        OBVEVO.Interop.Elrolor.ElrolorFailureToApplyRulesOnExemptionMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 
@@ -518,24 +518,24 @@ Partial Public Class MainController
 
     Public Sub SendPersonSubsidiaryDeclaration()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
 
-        OBVEVO.Interop.Elrolor.ElrolorDeclarationPersonSusidiaryMessage(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
+        OBVEVO.Interop.Elrolor.ElrolorDeclarationPersonSusidiaryMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 
     End Sub
     Public Sub SendCreditorChoiceRightChange()
 
-        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+        If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
 
-        OBVEVO.Interop.Elrolor.ElrolorChangeCreditorChoiceRightSubsidiaryMessage(ManagerProcedureForms.AmaState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
+        OBVEVO.Interop.Elrolor.ElrolorChangeCreditorChoiceRightSubsidiaryMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
         Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
 

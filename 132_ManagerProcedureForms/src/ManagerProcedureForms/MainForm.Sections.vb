@@ -590,7 +590,7 @@ Partial Public Class MainController
 
     Public Sub OpenBankruptcyPetition()
         Dim mngDS As ManagerDS = ManagerBO.GetAll(Nothing)
-        Dim supportManagerID As Guid = ManagerProcedureForms.AmaState.CurrentManagerId
+        Dim supportManagerID As Guid = CreditorClaims.WorkspaceState.CurrentManagerId
         ' With no current manager, the only manager is used when exactly one exists. With zero
         ' managers, or several and none current, the ID stays empty and the warning below is
         ' shown.
@@ -608,7 +608,7 @@ Partial Public Class MainController
             Alert.Warning(Nothing, "Для открытия формы заявления о банкротстве гражданина, требуется, чтобы была создана как минимум одна процедура")
             Exit Sub
         End If
-        Dim isExpired As Boolean = (ManagerProcedureForms.AmaState.MaxSupportDate >= DateTime.Now)
+        Dim isExpired As Boolean = (CreditorClaims.WorkspaceState.MaxSupportDate >= DateTime.Now)
         Dim manProcID As Guid = AMAState.ManProcId
         Dim formBankruptcyPetitionPhysical As New FormBankruptcyPetitionPhysical(manProcID, AddressOf PrintPetition.PrintPetition, AddressOf PrintPetition.OpenDocument, isExpired, AddressOf View.CallSupportPage, BO.DeptorBO.NeedUseNewMethod(LicenseState.LicenseState.DebtorId))
 
@@ -639,7 +639,7 @@ Partial Public Class MainController
             If DSInstallISPath IsNot Nothing Then
                 SignerAppPath = IO.Path.Combine(DSInstallISPath.ToString(), "DigitalSignatureManager.exe")
                 If IO.File.Exists(SignerAppPath) Then
-                    Dim ProcedureFolderPath As String = FileStorageBO.GetProcedureFolderPath(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, Nothing)
+                    Dim ProcedureFolderPath As String = FileStorageBO.GetProcedureFolderPath(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, Nothing)
                     ' CreateDirectory does nothing when the folder already exists. It makes sure
                     ' the folder is there before the utility is pointed at it.
                     IO.Directory.CreateDirectory(ProcedureFolderPath)

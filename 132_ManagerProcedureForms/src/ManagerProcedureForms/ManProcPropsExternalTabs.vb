@@ -478,7 +478,7 @@ Namespace ManagerProcedureForms
             End If
 
             ' After the support end date, the search by message number is hidden.
-            If AmaState.MaxSupportDate < Date.Now Then
+            If WorkspaceState.MaxSupportDate < Date.Now Then
                 settingForm.HideFindByMessageNumberBtn = True
             End If
 

@@ -73,7 +73,7 @@ Public Class ManagerLookupForm
 #End Region
 
 #Region "Private methods"
-    Private ReadOnly Property CurrentAmaState() As AmaState
+    Private ReadOnly Property CurrentAmaState() As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
@@ -149,7 +149,7 @@ Public Class ManagerLookupForm
     ''' </summary>
     Private Sub SelectManager()
         For Each row As Xceed.Grid.DataRow In Me.ManagerSelectorGrid.Grid.DataRows
-            If (CType(row.Cells("manager_id").Value, Guid) = AmaState.CurrentManagerId) Then
+            If (CType(row.Cells("manager_id").Value, Guid) = WorkspaceState.CurrentManagerId) Then
                 Me.ManagerSelectorGrid.Grid.SelectedRows.Clear()
                 Me.ManagerSelectorGrid.Grid.SelectedRows.Add(row)
                 ' Setting CurrentRow raises CurrentRowChanged, so lookupState.CurrentRow follows

@@ -226,7 +226,7 @@ Partial Public Class ManagerProcedureForm
         Try
             ' The access check applies only when g_IsProPlus is set. If the check itself throws,
             ' the error is logged and the steps below still run.
-            If g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If

@@ -139,7 +139,7 @@ Namespace ManagerProcedureForms
 						' dialog still returns the saved values.
 						Dim model As CS.RegisterInfo.Models.MassMediaPublicationModel = CS.RegisterInfo.Contollers.MassMediaController.GetModel(Owner._manProcId)
 						Dim dialogNewProcedureController As MainController = CType(AMABaseController.Instance, MainController)
-						Dim newProcedureId = AmaState.CurrentManager.Id
+						Dim newProcedureId = WorkspaceState.CurrentUser.Id
 						Dim result As CS.RegisterInfo.Models.MassMediaPublicationModel =
 										CS.RegisterInfo.Contollers.RegisterKommersantController.OpenMassMediaForm(Owner.ManProcId, newProcedureId, Nothing, Owner)
 						If result Is Nothing Then

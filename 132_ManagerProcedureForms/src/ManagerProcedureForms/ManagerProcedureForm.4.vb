@@ -31,7 +31,7 @@ Namespace ManagerProcedureForms
             Try
                 If Common.g_IsProPlus Then
                     Dim permissionCheckResult As Boolean = PermissionChecker.IsOperationAvailable(
-                        AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.ManagerProcedure.Update)
+                        WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.ManagerProcedure.Update)
                     If Not permissionCheckResult Then
                         Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
                         Me.DialogResult = DialogResult.None
@@ -79,7 +79,7 @@ Namespace ManagerProcedureForms
                         ' The handler is attached only for the duration of the move and is
                         ' detached in Finally, even on failure.
                         AddHandler moveDao.RIFolderMoveFail, AddressOf ShowWarning
-                        moveDao.MoveProcedure(newProcedureId, moveRow, Common.g_IsProPlus, AmaState.CurrentManager.Id)
+                        moveDao.MoveProcedure(newProcedureId, moveRow, Common.g_IsProPlus, WorkspaceState.CurrentUser.Id)
                         Me.DialogResult = System.Windows.Forms.DialogResult.OK
                         ' An exception from this call also lands in the catch and resets
                         ' DialogResult to None.
@@ -103,7 +103,7 @@ Namespace ManagerProcedureForms
                         Me.DialogResult = System.Windows.Forms.DialogResult.None
                         Exit Sub
                     End If
-                    ManagerProcedureBO.MoveRIToRD(_procedureDataSet, AmaState.CurrentManager, AddressOf ShowMoveFailWarning)
+                    ManagerProcedureBO.MoveRIToRD(_procedureDataSet, WorkspaceState.CurrentUser, AddressOf ShowMoveFailWarning)
                     Me.DialogResult = System.Windows.Forms.DialogResult.OK
                     SendProcedureStatistic(procedureRow.procedure_id)
                     Exit Sub
@@ -128,7 +128,7 @@ Namespace ManagerProcedureForms
                 ' accounts, related data and files copied below.
                 Dim oldProcedureId As Guid = _manProcId
                 If _formMode = 1 OrElse _formMode = 3 Then
-                    _manProcId = ManagerProcedureBO.Create(_procedureDataSet, AmaState.CurrentManager, transaction)
+                    _manProcId = ManagerProcedureBO.Create(_procedureDataSet, WorkspaceState.CurrentUser, transaction)
                     DataExchangeBO.CreateNew(_manProcId, transaction)
                     transaction.Commit()
                 Else
@@ -236,7 +236,7 @@ Namespace ManagerProcedureForms
                     SyncEfrsbDemand(procedureRow, DirectCast(wbPublishInfo.ObjectForScripting, PublishInfoTabExternal))
                     SyncCourtName(procedureRow)
                 End If
-                AmaState.CurrentManagerId = _managerId
+                WorkspaceState.CurrentManagerId = _managerId
                 Me.DialogResult = System.Windows.Forms.DialogResult.OK
                 HasUnsavedContinuation = False
                 If ManagerProcedurePropsRow IsNot Nothing AndAlso Not ManagerProcedurePropsRow.Ismanager_emailNull AndAlso Not String.IsNullOrEmpty(ManagerProcedurePropsRow.manager_email) Then

@@ -176,7 +176,7 @@ Partial Public Class ManagerProcedureForm
             Dim conn As IDbConnection = DB.GetConnectionByConfig()
             DB.OpenDbConnection(conn)
 
-            MessageBO.CheckFirstMeetingForRi(assport, _deptorRow, AmaState.CurrentManager.Id, conn)
+            MessageBO.CheckFirstMeetingForRi(assport, _deptorRow, WorkspaceState.CurrentUser.Id, conn)
             conn.Close()
         Catch ex As Exception
             _log.Error("Произошла ошибка при обновлении уведомления о собрании", ex)

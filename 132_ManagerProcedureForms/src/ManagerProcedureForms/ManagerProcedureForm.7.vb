@@ -36,7 +36,7 @@ Namespace ManagerProcedureForms
             Try
                 Dim canSaveOperation As Boolean = True
                 If Common.g_IsProPlus Then
-                    canSaveOperation = PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonEmployer.Update)
+                    canSaveOperation = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Update)
                     If Not canSaveOperation Then
                         Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
                         Return
@@ -210,7 +210,7 @@ Namespace ManagerProcedureForms
             Try
                 Dim canSaveOperation As Boolean = True
                 If Common.g_IsProPlus Then
-                    canSaveOperation = PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonLeader.Update)
+                    canSaveOperation = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonLeader.Update)
                     If Not canSaveOperation Then
                         Alert.Warning(Me, PermissionChecker.NotEnoughLeaderAccessLevel)
                         Return
@@ -272,7 +272,7 @@ Namespace ManagerProcedureForms
         Public Sub DeleteProcedure() Implements IManagerProcedureForm.DeleteProcedure
             Try
                 If Common.g_IsProPlus Then
-                    Dim IsOperationAvailable As Boolean = PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.ManagerProcedure.Delete)
+                    Dim IsOperationAvailable As Boolean = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.ManagerProcedure.Delete)
                     If Not IsOperationAvailable Then
                         Alert.Warning(Me, "Доступ запрещен. Удалить процедуру может только суперпользователь или руководитель данной процедуры.")
                         ' None keeps a modal form from closing on a refused delete.
@@ -302,7 +302,7 @@ Namespace ManagerProcedureForms
                     EfrsbDemandController.DeleteAllByManProcId(Me.ManProcId, DB.g_Connection, Nothing)
                     CurrentAction = ProcedureNotice.ProcedureDelete
                     HasUnsavedContinuation = False
-                    LogsController.RecordNewLogInfo(_manProcId, AmaState.CurrentManager.Id, ActionType.Delete, SectionType.ManagerProcInfo, comment, "ManagerProcedure", _manProcId)
+                    LogsController.RecordNewLogInfo(_manProcId, WorkspaceState.CurrentUser.Id, ActionType.Delete, SectionType.ManagerProcInfo, comment, "ManagerProcedure", _manProcId)
 
                     Me.Close()
                 Catch ex As IOException
@@ -313,7 +313,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Function BuildDeleteLogMessage() As String
-            Return String.Format("Процедура {0}, {1} удалена пользователем {2}", Me.ManagerProcedurePropsRow.d_name, Me.ManagerProcedurePropsRow.p_shortname, AmaState.CurrentManager.Login)
+            Return String.Format("Процедура {0}, {1} удалена пользователем {2}", Me.ManagerProcedurePropsRow.d_name, Me.ManagerProcedurePropsRow.p_shortname, WorkspaceState.CurrentUser.Login)
         End Function
 
 #End Region
@@ -445,7 +445,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
             Try
                 Dim canSaveOperation As Boolean = True
                 If Common.g_IsProPlus Then
-                    canSaveOperation = PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonEmployer.Create)
+                    canSaveOperation = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Create)
                     If Not canSaveOperation Then
                         Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
                         Return

@@ -30,7 +30,7 @@ Namespace ManagerProcedureForms
       ' Проверка уровня доступа
       Try
         If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, CommonEmployer.Delete) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Delete) Then
 
           Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
           Exit Sub
@@ -52,7 +52,7 @@ Namespace ManagerProcedureForms
       ' Проверка уровня доступа
       Try
         If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, CommonEmployer.Create) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Create) Then
 
           Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
           Exit Sub
@@ -89,7 +89,7 @@ Namespace ManagerProcedureForms
       Try
         ' Without update rights the appeal opens read-only instead of being refused.
         If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, CommonEmployer.Update) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Update) Then
 
           iReadonly = True
         End If
@@ -124,7 +124,7 @@ Namespace ManagerProcedureForms
       ' Проверка уровня доступа
       Try
         If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, CommonEmployer.Create) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Create) Then
 
           Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
           Exit Sub
@@ -156,7 +156,7 @@ Namespace ManagerProcedureForms
       Dim onReadOnly As Boolean = False
       Try
         If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, CommonEmployer.Update) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Update) Then
 
           onReadOnly = True
         End If
@@ -176,7 +176,7 @@ Namespace ManagerProcedureForms
       ' Проверка уровня доступа
       Try
         If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, CommonEmployer.Delete) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Delete) Then
 
           Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
           Exit Sub
@@ -216,7 +216,7 @@ Namespace ManagerProcedureForms
 
     ' Открытие дополнительного окна к мерам
     Private Sub OpenMeasure(measureid As Guid)
-      Dim IO As New MailOutProps.MailOutPropsForm(ManProcId, measureid, AmaState.CurrentManager.Id, Nothing, False, False, Nothing, 0)
+      Dim IO As New MailOutProps.MailOutPropsForm(ManProcId, measureid, WorkspaceState.CurrentUser.Id, Nothing, False, False, Nothing, 0)
       If IO.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
         Call UpdateFields()
       End If
@@ -229,7 +229,7 @@ Namespace ManagerProcedureForms
       ' Проверка уровня доступа
       Try
         If Common.g_IsProPlus AndAlso
-            Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, CommonEmployer.Create) Then
+            Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Create) Then
 
           Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
           Exit Sub
@@ -239,7 +239,7 @@ Namespace ManagerProcedureForms
         _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
       End Try
 
-      Dim wndEMR As New MailOutProps.MailOutMeasureForm(ManProcId, Guid.Empty, AmaState.CurrentManager.Id, mmr, False)
+      Dim wndEMR As New MailOutProps.MailOutMeasureForm(ManProcId, Guid.Empty, WorkspaceState.CurrentUser.Id, mmr, False)
       If wndEMR.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
         ' The measure list is reloaded from the saved JSON before the fields are rebuilt.
         LoadFromString(_procedureDataSet.ManagerProcedure(0).measure)
@@ -248,7 +248,7 @@ Namespace ManagerProcedureForms
     End Sub
 
     Private Sub OpenFormEfimerOnProcStep(measureid As Guid)
-      Dim wndEMR As New MailOutProps.MailOutMeasureForm(ManProcId, measureid, AmaState.CurrentManager.Id, Nothing, False)
+      Dim wndEMR As New MailOutProps.MailOutMeasureForm(ManProcId, measureid, WorkspaceState.CurrentUser.Id, Nothing, False)
       If wndEMR.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
         Call UpdateFields()
       End If

@@ -138,7 +138,7 @@ Partial Public Class ManagerProcedureForm
         Try
             'режим ПРОФ предусматривает наличие прав на работу с проверкой доступа
             If (Common.g_IsProPlus _
-            AndAlso Not PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonLeader.Update)) Then
+            AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonLeader.Update)) Then
 
                 Alert.Warning(Me, PermissionChecker.NotEnoughLeaderAccessLevel())
 
@@ -152,11 +152,11 @@ Partial Public Class ManagerProcedureForm
         Dim declaratedProcId As Integer = 5
 
         Dim permissionController As New UserPermissionController(DB.g_Connection)
-        Dim projectGroups As List(Of ProjectGroup) = CType(permissionController.GetAvailableProjectGroup(AmaState.CurrentManager, declaratedProcId), List(Of ProjectGroup))
+        Dim projectGroups As List(Of ProjectGroup) = CType(permissionController.GetAvailableProjectGroup(WorkspaceState.CurrentUser, declaratedProcId), List(Of ProjectGroup))
 
         Dim description = $"{_procedureDataSet.ManagerProcedure(0).d_name}, {_procedureDataSet.ManagerProcedure(0).p_shortname}"
 
-        Using formChooseProjectGroup As New FormChangeManagerProcedureProjectGroup(AmaState.CurrentManager, projectGroups, _projectGroup.Title, description)
+        Using formChooseProjectGroup As New FormChangeManagerProcedureProjectGroup(WorkspaceState.CurrentUser, projectGroups, _projectGroup.Title, description)
             If formChooseProjectGroup.ShowDialog() = DialogResult.OK Then
                 Dim newGroup As ProjectGroup = formChooseProjectGroup.NewProjectGroup
 

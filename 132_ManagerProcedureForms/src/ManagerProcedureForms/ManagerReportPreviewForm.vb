@@ -268,8 +268,8 @@ Namespace ManagerProcedureForms
         Public Function GetSupportActive() As String Implements IPreviewDataExternal.GetSupportActive
             ' The support date is refreshed before the comparison. Support counts as active
             ' through the whole last day, because only the date parts are compared.
-            AmaState.MaxSupportDateGetExecute()
-            Return JsonConvert.SerializeObject(AmaState.MaxSupportDate.Date >= Date.Now.Date)
+            WorkspaceState.MaxSupportDateGetExecute()
+            Return JsonConvert.SerializeObject(WorkspaceState.MaxSupportDate.Date >= Date.Now.Date)
         End Function
 
         ''' <summary>
@@ -697,7 +697,7 @@ Namespace ManagerProcedureForms
                             Case "OpenSubsidiaryForm"
                                 senderStr = JsonConvert.SerializeObject(ManagerReportData.SubsidiaryDataCollect())
                             Case "OpenManagerProps"
-                                Dim mdb = New ManagerPropertiesForm(AmaState.CurrentManagerId, False)
+                                Dim mdb = New ManagerPropertiesForm(WorkspaceState.CurrentManagerId, False)
 
                                 ' The email warning text is turned on when the procedure row
                                 ' already holds a manager email.

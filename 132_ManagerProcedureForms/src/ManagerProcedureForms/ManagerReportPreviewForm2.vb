@@ -523,7 +523,7 @@ Public Class ManagerReportPreviewForm2
                                data = JsonConvert.SerializeObject(ManagerReportData.SubsidiaryDataCollect(main_doc_id))
 
                            Case "OpenManagerProps"
-                               Dim managerForm As New ManagerPropertiesForm(AmaState.CurrentManagerId, False)
+                               Dim managerForm As New ManagerPropertiesForm(WorkspaceState.CurrentManagerId, False)
                                If managerForm.ShowDialog() = DialogResult.OK Then
                                    ' Re-read after OK because the dialog may have changed the row
                                    ' read before Invoke.

@@ -440,7 +440,7 @@ Namespace ManagerProcedureForms
 
 				' The fields are filled only when no manager is logged in or the user is a
 				' superuser. Otherwise the row keeps the defaults from NewManagerRow.
-				If AmaState.CurrentManager Is Nothing OrElse AmaState.IsSuperuser Then
+				If WorkspaceState.CurrentUser Is Nothing OrElse WorkspaceState.IsSuperuser Then
 					DBCommon.SetDbValue(managerRow, "lastname", _model.lastName.Trim(), DBCommon.DBTypeEnum.String)
 					DBCommon.SetDbValue(managerRow, "firstname", _model.firstName.Trim(), DBCommon.DBTypeEnum.String)
 					DBCommon.SetDbValue(managerRow, "middlename", _model.middleName.Trim(), DBCommon.DBTypeEnum.String)
@@ -592,7 +592,7 @@ Namespace ManagerProcedureForms
 				_form.Visible = False
 				_form.Close()
 				_form.DialogResult = DialogResult.Cancel
-				AmaState.nks()
+				WorkspaceState.nks()
 				LicenseManager3.A(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
 			End If
 			Return _verifyConfirmCodeResult
@@ -983,7 +983,7 @@ Namespace ManagerProcedureForms
 
 
 		Public Function getEdition() As String Implements IBridgeManagerSearch.getEdition
-			Return AmaState.ProductEdition
+			Return WorkspaceState.ProductEdition
 		End Function
 
 		''' <summary>
@@ -1137,7 +1137,7 @@ Namespace ManagerProcedureForms
 #End Region
 
 		''' <summary>
-		''' On success, this does the same handover as verifyConfirmCode, but without AmaState.nks.
+		''' On success, this does the same handover as verifyConfirmCode, but without WorkspaceState.nks.
 		''' </summary>
 		Public Function transferWorkplace(ByVal code As String) As Boolean Implements IBridgeManagerSearch.transferWorkplace
 			Dim worker As New BackgroundWorker

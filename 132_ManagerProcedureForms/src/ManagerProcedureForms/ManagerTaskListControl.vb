@@ -32,7 +32,7 @@ Namespace ManagerProcedureForms
             Me.wbTasksList.IsWebBrowserContextMenuEnabled = False
         End Sub
 
-        Protected ReadOnly Property AMAState() As ManagerProcedureForms.AmaState
+        Protected ReadOnly Property AMAState() As CreditorClaims.WorkspaceState
             Get
                 ' Works only while the base controller is a MainController; any other type throws
                 ' InvalidCastException.

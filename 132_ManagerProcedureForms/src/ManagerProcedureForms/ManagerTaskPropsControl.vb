@@ -633,7 +633,7 @@ Namespace ManagerProcedureForms
             Dim logsController = New LogsController()
             ' Logged after Create so the description reads the values stored in the row.
             ' DescribeMailOut reads typed columns, and every one of them is set above.
-            logsController.AddLogsToRow(mailOutRow, "Создана запись ", DescribeMailOut(mailOutRow), ManagerProcedureForms.AmaState.CurrentManager.Id, _manProcId)
+            logsController.AddLogsToRow(mailOutRow, "Создана запись ", DescribeMailOut(mailOutRow), CreditorClaims.WorkspaceState.CurrentUser.Id, _manProcId)
             logsController.SaveLogsToDB(Nothing)
 
         End Sub
@@ -742,7 +742,7 @@ Namespace ManagerProcedureForms
                 _logger.ErrorFormat("Ошибка при отправке статистики на Google: {0}", exc)
             End Try
 
-            AMAState.MainForm.ManagerTaskController.CompleteTask(taskId, comment, ManagerProcedureForms.AmaState.CurrentManager.Id)
+            AMAState.MainForm.ManagerTaskController.CompleteTask(taskId, comment, CreditorClaims.WorkspaceState.CurrentUser.Id)
 
             ' The content is refreshed only when the page asks for it; ga is passed on to the
             ' refresh.
@@ -784,7 +784,7 @@ Namespace ManagerProcedureForms
                 _logger.ErrorFormat("Ошибка при отправке статистики на Google: {0}", exc)
             End Try
 
-            AMAState.MainForm.ManagerTaskController.BreakCurrentTask(taskId, comment, ManagerProcedureForms.AmaState.CurrentManager.Id)
+            AMAState.MainForm.ManagerTaskController.BreakCurrentTask(taskId, comment, CreditorClaims.WorkspaceState.CurrentUser.Id)
 
             If REMOVE_FROM_CONTENT Then
                 AMAState.MainForm.RefreshCourtContent(ga)
@@ -1468,7 +1468,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Throws InvalidCastException if the current controller is not a MainController.
         ''' </summary>
-        Protected ReadOnly Property AMAState As ManagerProcedureForms.AmaState
+        Protected ReadOnly Property AMAState As CreditorClaims.WorkspaceState
             Get
                 Return DirectCast(AMABaseController.Instance, MainController).AMAState
             End Get

@@ -141,7 +141,7 @@ Friend NotInheritable Class MenuDialogHelpers
     ''' Показать панель навигации.
     ''' </summary>
     ''' <param name="form">Форма.</param>
-    Public Shared Sub ShowNavigationPanel(ByVal form As AmaState)
+    Public Shared Sub ShowNavigationPanel(ByVal form As WorkspaceState)
         Dim editForm As TemplateFormState = TryCast(form, TemplateFormState)
         If editForm IsNot Nothing Then
             editForm.FormActionTemplate.m_PanelNavigate.ShowPanel()
@@ -152,7 +152,7 @@ Friend NotInheritable Class MenuDialogHelpers
     ''' Переключить панель навигации.
     ''' </summary>
     ''' <param name="form">Форма.</param>
-    Public Shared Sub ToggleNavigationPanel(ByVal form As AmaState)
+    Public Shared Sub ToggleNavigationPanel(ByVal form As WorkspaceState)
         Dim editForm As TemplateFormState = TryCast(form, TemplateFormState)
         If editForm IsNot Nothing Then
             editForm.FormActionTemplate.m_PanelNavigate.TogglePanel()

@@ -29,11 +29,11 @@ Public Class MonitoringProceduresBridge
     End Sub
 
     Public Function GetAmaEdition() As String Implements GARTARO.MonitoringProcedures.Main.IMonitoringProceduresBridge.GetGartaroEdition
-        Return AmaState.ProductEdition
+        Return WorkspaceState.ProductEdition
     End Function
 
     Public Function GetUserManager() As Guid Implements GARTARO.MonitoringProcedures.Main.IMonitoringProceduresBridge.GetUserManager
-        Return AmaState.CurrentManagerId
+        Return WorkspaceState.CurrentManagerId
     End Function
 
     Public Function GetShowClosedProceduresValue() As Boolean Implements GARTARO.MonitoringProcedures.Main.IMonitoringProceduresBridge.GetShowClosedProceduresValue
@@ -49,8 +49,8 @@ Public Class MonitoringProceduresBridge
         Dim tabsPosition = "vertical"
         If Not String.IsNullOrEmpty(OBVEVO.Common.Settings.Instance.AMonitoringProceduresTabsView) Then
             Dim userTabs As Dictionary(Of Guid, String) = JsonConvert.DeserializeObject(Of Dictionary(Of Guid, String))(OBVEVO.Common.Settings.Instance.AMonitoringProceduresTabsView)
-            If userTabs.ContainsKey(AmaState.CurrentManager.Id) Then
-                tabsPosition = userTabs(AmaState.CurrentManager.Id)
+            If userTabs.ContainsKey(WorkspaceState.CurrentUser.Id) Then
+                tabsPosition = userTabs(WorkspaceState.CurrentUser.Id)
             End If
         End If
         Return tabsPosition
@@ -61,7 +61,7 @@ Public Class MonitoringProceduresBridge
     ''' for the same manager replaces its value.
     ''' </summary>
     Public Sub SaveTabsPosition(tabsPosition As String) Implements GARTARO.MonitoringProcedures.Main.IMonitoringProceduresBridge.SaveTabsPosition
-        Dim userid As Guid = AmaState.CurrentManager.Id
+        Dim userid As Guid = WorkspaceState.CurrentUser.Id
         Dim post As Dictionary(Of Guid, String)
         If String.IsNullOrEmpty(OBVEVO.Common.Settings.Instance.AMonitoringProceduresTabsView) Then
             post = New Dictionary(Of Guid, String) From {{userid, tabsPosition}}

@@ -34,7 +34,7 @@ Public Class NamedFilterParams
    ''' Shows the template dialog only when the filter has field filters. Returns False only on
    ''' Cancel.
    ''' </summary>
-   Public Shared Function ConfirmFilterTemplate(tmpFilter As NamedCustomDBFilter, tmpParams As AmaState) As Boolean
+   Public Shared Function ConfirmFilterTemplate(tmpFilter As NamedCustomDBFilter, tmpParams As WorkspaceState) As Boolean
       If tmpFilter.FieldFilters.Count > 0 Then
          Dim nFilterDialogArg As New FilterTemplateDialogArguments(tmpFilter, New AMADataMap)
          Dim FilterDialog As Form = New FilterTemplateDialog(nFilterDialogArg)

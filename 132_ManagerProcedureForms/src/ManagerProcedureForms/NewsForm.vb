@@ -56,7 +56,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Public Shared Function BuildVotingLink() As String
-            Dim managerData As ManagerDS = ManagerBO.GetById(AmaState.CurrentManagerId)
+            Dim managerData As ManagerDS = ManagerBO.GetById(WorkspaceState.CurrentManagerId)
             Dim link As String
 
             ' Without ProPlus the link also carries the manager's register number, e.g.

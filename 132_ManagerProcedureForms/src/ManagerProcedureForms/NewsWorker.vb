@@ -23,9 +23,9 @@ Namespace ManagerProcedureForms
             ' Loops until a manager is selected or cancellation is requested. On cancellation it
             ' returns Guid.Empty.
             Do
-            Loop While AmaState.CurrentManagerId = Guid.Empty AndAlso Not Worker.CancellationPending
+            Loop While WorkspaceState.CurrentManagerId = Guid.Empty AndAlso Not Worker.CancellationPending
             _log.Debug("АУ выбран")
-            Return AmaState.CurrentManagerId
+            Return WorkspaceState.CurrentManagerId
         End Function
 
         Private Function TryCheckNews() As Boolean
@@ -39,8 +39,8 @@ Namespace ManagerProcedureForms
                     Using Connection As IDbConnection = OBVEVO.Data.DB.GetConnectionByConfig()
                         OBVEVO.Data.DB.OpenDbConnection(Connection)
 
-                        OBVEVO.Data.BO.MessageBO.CheckNews(selectedManagerId, AmaState.ProductEdition, Connection) 'Проверяем новости компании
-                        OBVEVO.Data.BO.MessageBO.DeleteOldMessages(AmaState.CurrentManager.Id, Connection) 'Удаляем старые новости
+                        OBVEVO.Data.BO.MessageBO.CheckNews(selectedManagerId, WorkspaceState.ProductEdition, Connection) 'Проверяем новости компании
+                        OBVEVO.Data.BO.MessageBO.DeleteOldMessages(WorkspaceState.CurrentUser.Id, Connection) 'Удаляем старые новости
                         BackgroundThreadManager.Instance.b()
                         Connection.Close()
                     End Using

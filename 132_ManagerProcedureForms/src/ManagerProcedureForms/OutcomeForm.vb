@@ -65,7 +65,7 @@ Public Class OutcomeForm
 
 #Region " Properties "
 
-    Private ReadOnly Property CurrentState As AmaState
+    Private ReadOnly Property CurrentState As WorkspaceState
         Get
             Return DirectCast(AMABaseController.Instance, MainController).AMAState
         End Get
@@ -172,12 +172,12 @@ Public Class OutcomeForm
                 Dim projectGroup = GARTARO.Data.CS.UserPermission.ProjectGroupController.Instance.GetByManProcId(m_ManagerProcedureId, Nothing)
                 If isCrate Then
                     accept = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(
-                  AmaState.CurrentManager,
+                  WorkspaceState.CurrentUser,
                   projectGroup,
                   GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
                 Else
                     accept = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(
-                  AmaState.CurrentManager,
+                  WorkspaceState.CurrentUser,
                   projectGroup,
                   GARTARO.Common.CS.AppCommands.CommonEmployer.Update)
                 End If
@@ -372,7 +372,7 @@ Public Class OutcomeForm
         ' Read after Update, so a new expense now has its id. From here on NewOutcome returns
         ' False and a later save edits this row.
         TransactionId = owner.transaction_id
-        OBVEVO.Data.BO.UserBO.SetOpenCreateFormClaimCur(AmaState.CurrentManager.Id, True, Nothing)
+        OBVEVO.Data.BO.UserBO.SetOpenCreateFormClaimCur(WorkspaceState.CurrentUser.Id, True, Nothing)
 
         ' m_ContactID comes from the recipient chosen on the page. If no contact matches, the
         ' message is only informational, and the claim below is still saved with whatever contact
@@ -545,11 +545,11 @@ Public Class OutcomeForm
         ' is created from the manager record if no contact has that name. The claim text gets a
         ' suffix, so "Почтовые" becomes "Почтовые, оплата за счет средств АУ".
         If accountGroup("name").Equals("Собственные средства АУ") OrElse accountGroup("name").Equals("Средства АУ") Then
-            Dim arbitrCont As ContactDS = ContactBO.ExistsByName(ManagerBO.GetManagerName(AmaState.CurrentManagerId, False, Nothing, False, Nothing), Guid.Empty, Nothing)
+            Dim arbitrCont As ContactDS = ContactBO.ExistsByName(ManagerBO.GetManagerName(WorkspaceState.CurrentManagerId, False, Nothing, False, Nothing), Guid.Empty, Nothing)
             If arbitrCont.Contact.Count > 0 Then
                 m_ContactID = arbitrCont.Contact(0).contact_id
             Else
-                Dim _manager_contact_id = ContactBO.CreateContactOnBasisManager(ManagerBO.GetById(AmaState.CurrentManagerId).Manager(0), Nothing)
+                Dim _manager_contact_id = ContactBO.CreateContactOnBasisManager(ManagerBO.GetById(WorkspaceState.CurrentManagerId).Manager(0), Nothing)
                 arbitrCont = ContactBO.GetById(_manager_contact_id, Nothing, Nothing)
                 m_ContactID = arbitrCont.Contact(0).contact_id
                 AuditLogger.Write(arbitrCont, "Создана запись ", m_ManagerProcedureId, Nothing)
@@ -582,7 +582,7 @@ Public Class OutcomeForm
         ' SaveCreditor must run before the claim is added, because it sets the claim's registry_id
         ' and queue.
         SaveCreditor(c_claim, m_ContactID, Integer.Parse(reditorClaim), _claim_date)
-        UserProcedureBO.CheckUserProcedure(AmaState.CurrentManager.Id, m_ManagerProcedureId)
+        UserProcedureBO.CheckUserProcedure(WorkspaceState.CurrentUser.Id, m_ManagerProcedureId)
 
         c_claim.include = True
 

@@ -39,7 +39,7 @@ Namespace ManagerProcedureForms
         Public ReadOnly Property SupportIsActive As Boolean Implements IModuleRosaBridge.SupportIsActive
             Get
                 ' Support is active while MaxSupportDate is at or after the current moment.
-                If 0 <= Date.Compare(AmaState.MaxSupportDate, Date.Now) Then
+                If 0 <= Date.Compare(WorkspaceState.MaxSupportDate, Date.Now) Then
                     Return True
 
                 Else

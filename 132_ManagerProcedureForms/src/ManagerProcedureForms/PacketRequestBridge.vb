@@ -193,8 +193,8 @@ Public Class PacketRequestBridge
     ''' today still counts as active.
     ''' </summary>
     Public Function GetSupportIsActive() As Boolean Implements IPacketRequestBridge.GetSupportIsActive
-        AmaState.GetMaxSupportDate()
-        Return (AmaState.MaxSupportDate.Date >= Date.Now.Date)
+        WorkspaceState.GetMaxSupportDate()
+        Return (WorkspaceState.MaxSupportDate.Date >= Date.Now.Date)
     End Function
 
     Public Function GetIsLite() As Boolean Implements IPacketRequestBridge.GetIsLite
@@ -231,7 +231,7 @@ Public Class PacketRequestBridge
         Dim fileItemInfo As FileInfo
         For Each docPath In validFilePath
             fileItemInfo = New FileInfo(docPath)
-            LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, AmaState.CurrentManager?.Id, fileItemInfo.Name, docPath, Guid.Empty, ActionType.Generate, SectionType.Documents, "Document")
+            LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, WorkspaceState.CurrentUser?.Id, fileItemInfo.Name, docPath, Guid.Empty, ActionType.Generate, SectionType.Documents, "Document")
         Next
     End Sub
 
@@ -862,7 +862,7 @@ Public Class PacketRequestBridge
             Dim searchUrl As String = $"{OBVEVO.Common.Settings.Instance.ALinkAnalytics}"
             ' Unlike GetSupportIsActive, this uses the cached MaxSupportDate and compares it with
             ' the current time, not just the date.
-            Dim supportActive As Boolean = (AmaState.MaxSupportDate >= Date.Now)
+            Dim supportActive As Boolean = (WorkspaceState.MaxSupportDate >= Date.Now)
             searchSettings = New SearchSettings() With {
                 .Token = token,
                 .SearchUrl = searchUrl,
@@ -1282,7 +1282,7 @@ Public Class PacketRequestBridge
 
     Public Sub ShowActivateSupportForm() Implements IPacketRequestBridge.ShowActivateSupportForm
         LicenseManager3.OpenDordadorBuyPage()
-        AmaState.GetMaxSupportDate()
+        WorkspaceState.GetMaxSupportDate()
     End Sub
 
     ''' <summary>

@@ -124,7 +124,7 @@ Partial Public Class PacketRequestForm
     ''' <summary>
     ''' Throws if the controller instance is not a MainController.
     ''' </summary>
-    Private ReadOnly Property SessionState As AmaState
+    Private ReadOnly Property SessionState As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
@@ -204,7 +204,7 @@ Partial Public Class PacketRequestForm
         _procedureId = requestInfo.ManagerProcedure(0).procedure_id
         _deptorShortName = DeptorBO.GetDeptorName(_deptorId, Nothing, Nothing)
         _managerProcedureListDataTable = ManagerProcedureListDataTable
-        Dim currentManagerId As Guid? = AmaState.CurrentManager?.Id
+        Dim currentManagerId As Guid? = WorkspaceState.CurrentUser?.Id
         ' Requires a current manager, because Value throws InvalidOperationException otherwise.
         _lookupHelper = New RequestPackageGenerator(Me, sonDoc, Me._deptorId, currentManagerId.Value, ManagerProcedureListDataTable, False)
         _mailOutControlHelper = New MailOutCreator(Me, sonDoc)
@@ -233,7 +233,7 @@ Partial Public Class PacketRequestForm
         _procedureId = id
         _deptorShortName = DeptorBO.GetDeptorName(_deptorId, Nothing, Nothing)
         _managerProcedureListDataTable = ManagerProcedureListDataTable
-        Dim currentManagerId As Guid? = AmaState.CurrentManager?.Id
+        Dim currentManagerId As Guid? = WorkspaceState.CurrentUser?.Id
         _lookupHelper = New RequestPackageGenerator(Me, sonDoc, Me._deptorId, currentManagerId.Value, ManagerProcedureListDataTable, False)
         _mailOutControlHelper = New MailOutCreator(Me, sonDoc)
         Me._bankCardNums = _bankCardNums
@@ -748,7 +748,7 @@ Partial Public Class PacketRequestForm
             IO.File.Copy(docWord, wordPath2, True)
             CreateHideCopy(wordPath2)
             ComBO.OpenWordDocument(wordPath2, True, False, False, False, False, "")
-            Dim currentManagerId As Guid? = AmaState.CurrentManager?.Id
+            Dim currentManagerId As Guid? = WorkspaceState.CurrentUser?.Id
             ' Requires a current manager, because Value throws InvalidOperationException when it
             ' is missing.
             LogsController.AddInfoToLogAboutGenerationDocument(SessionState.ManProcId, currentManagerId.Value, wordPath, wordPath2, Guid.Empty, ActionType.Generating, SectionType.CourtDocument, "Document")
@@ -1619,7 +1619,7 @@ Partial Public Class PacketRequestForm
             End Try
             Dim searchUrl = $"{OBVEVO.Common.Settings.Instance.ALinkAnalytics}"
             ' Support counts as active while the maximum support date has not passed.
-            Dim hasUpdate = AmaState.MaxSupportDate >= DateTime.Now
+            Dim hasUpdate = WorkspaceState.MaxSupportDate >= DateTime.Now
             result = JsonConvert.SerializeObject(New SearchSettings() With {.Token = tariffToken, .SearchUrl = searchUrl, .SupportIsActive = hasUpdate, .SearchAvailable = hasLicenseInfo, .Version = OBVEVO.Common.Settings.Instance.PRODUCT_VERSION_FULL})
         Catch
             result = JsonConvert.SerializeObject(New SearchSettings() With {.Token = String.Empty, .SearchUrl = String.Empty, .SupportIsActive = String.Empty, .SearchAvailable = String.Empty, .Version = OBVEVO.Common.Settings.Instance.PRODUCT_VERSION_FULL})
@@ -1646,7 +1646,7 @@ Partial Public Class PacketRequestForm
         If Not OBVEVO.Common.Common.g_IsProPlus Then
             Return True
         Else
-            Return PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, SessionState.ProjectGroup, tSpouseFolder)
+            Return PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, SessionState.ProjectGroup, tSpouseFolder)
         End If
     End Function
 

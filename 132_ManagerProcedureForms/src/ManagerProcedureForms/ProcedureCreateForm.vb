@@ -1217,7 +1217,7 @@ Namespace ManagerProcedureForms
             Try
                 Dim js = New JavaScriptSerializer
                 Dim controller = New UserPermissionController(DB.g_Connection)
-                Dim result = js.Serialize(controller.GetAvailableProjectGroup(AmaState.CurrentManager, PermissionType.InitProcedure))
+                Dim result = js.Serialize(controller.GetAvailableProjectGroup(WorkspaceState.CurrentUser, PermissionType.InitProcedure))
                 Return result
             Catch ex As Exception
                 _log.ErrorFormat("Ошибка при получении списка доступных пользователю рабочих групп: {0}", ex)
@@ -1238,7 +1238,7 @@ Namespace ManagerProcedureForms
             Dim search As SearchSettings = New SearchSettings() With {
                 .SearchUrl = "",
                 .Token = token,
-                .SupportIsActive = AmaState.MaxSupportDate >= Date.Now,
+                .SupportIsActive = WorkspaceState.MaxSupportDate >= Date.Now,
                 .SearchAvailable = If(String.IsNullOrEmpty(token), False, True)
             }
 

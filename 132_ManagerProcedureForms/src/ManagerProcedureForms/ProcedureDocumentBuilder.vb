@@ -101,8 +101,8 @@ Public Class ProcedureDocumentBuilder
             Dim oldDocId As Guid = Guid.Empty
 
             ' Stays Guid.Empty when no current manager is set.
-            If AmaState.CurrentManager IsNot Nothing Then
-                oldDocId = AmaState.CurrentManager.Id
+            If WorkspaceState.CurrentUser IsNot Nothing Then
+                oldDocId = WorkspaceState.CurrentUser.Id
             End If
 
             ' вызов генератора

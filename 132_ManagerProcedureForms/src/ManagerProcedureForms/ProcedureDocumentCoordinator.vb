@@ -35,7 +35,7 @@ Namespace ManagerProcedureForms
       mUserId = userId
       mOwnerForm = ownerForm
 
-      Dim Managers_BO As ManagerDS.ManagerRow = BO.ManagerBO.GetById(AmaState.CurrentManagerId).Manager.FirstOrDefault()
+      Dim Managers_BO As ManagerDS.ManagerRow = BO.ManagerBO.GetById(WorkspaceState.CurrentManagerId).Manager.FirstOrDefault()
       ' True only when a manager row exists and its signature image is not null.
       HasManagerSignature = (Not Managers_BO Is Nothing) AndAlso (Not Managers_BO.Issign_imageNull)
 

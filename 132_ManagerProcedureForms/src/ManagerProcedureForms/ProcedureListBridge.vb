@@ -17,7 +17,7 @@ Public Class ProcedureListBridge
   End Function
 
   Function GetCurrentUserId() As Guid Implements IProcedureListBridge.GetCurrentUserId
-    Return AmaState.CurrentManager.Id
+    Return WorkspaceState.CurrentUser.Id
   End Function
 
   Function IsEnterprise() As Boolean Implements IProcedureListBridge.IsEnterprise

@@ -33,7 +33,7 @@ Public Class ProcedureRegistrar
     ''' <summary>
     ''' CType throws InvalidCastException if the controller instance is not a MainController.
     ''' </summary>
-    Private ReadOnly Property AppState As AmaState
+    Private ReadOnly Property AppState As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
@@ -454,7 +454,7 @@ Public Class ProcedureRegistrar
         tempRecords.DebtorId = procedureInfo.Debtor.Id
         tempRecords.ManagerId = procedureInfo.ManagerId
         tempRecords.ManProcId = procedureInfo.ManProcId
-        registerBO.UpdateDataExchangeSettings(exchangeSettings, AmaState.CurrentManager.Id, tempRecords)
+        registerBO.UpdateDataExchangeSettings(exchangeSettings, WorkspaceState.CurrentUser.Id, tempRecords)
     End Sub
 
     ''' <summary>
@@ -474,8 +474,8 @@ Public Class ProcedureRegistrar
         transferSettings.SaveCourtDocs = exchangeSettings.SaveCourtDocs
         transferSettings.ManagerId = procedureInfo.ManagerId
 
-        transferSettings.UserId = AmaState.CurrentManager.Id
-        transferSettings.ProductEdition = AmaState.ProductEdition
+        transferSettings.UserId = WorkspaceState.CurrentUser.Id
+        transferSettings.ProductEdition = WorkspaceState.ProductEdition
         transferSettings.IsAutomatic = False
 
         transferSettings.IsSendDebtorsDebt = False
@@ -536,9 +536,9 @@ Public Class ProcedureRegistrar
         ' For a Guid, Nothing equals Guid.Empty, so this branch means no temporary record exists.
         ' That is the case when none was created or it was deleted and its id cleared.
         If procedureInfo.ManProcId = Nothing Then
-            registerBO.RegisterNewProcedure(procedureInfo, AmaState.CurrentManager.Id, OBVEVO.Common.Common.g_IsProPlus)
+            registerBO.RegisterNewProcedure(procedureInfo, WorkspaceState.CurrentUser.Id, OBVEVO.Common.Common.g_IsProPlus)
         Else
-            registerBO.UpdateDebtorAndSaveProcedure(procedureInfo, OBVEVO.Common.Common.g_IsProPlus, AmaState.CurrentManager.Id)
+            registerBO.UpdateDebtorAndSaveProcedure(procedureInfo, OBVEVO.Common.Common.g_IsProPlus, WorkspaceState.CurrentUser.Id)
         End If
 
         EfrsbDemandController.TryAddNewRowInDB(procedureInfo, DB.g_Connection, Nothing)

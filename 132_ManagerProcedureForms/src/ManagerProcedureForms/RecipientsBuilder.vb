@@ -93,7 +93,7 @@ Public Class RecipientsBuilder
             Dim searchUrl = $"{OBVEVO.Common.Settings.Instance.ALinkAnalytics}"
             ' Support is active up to and including the moment MaxSupportDate is reached, compared
             ' against local time.
-            Dim supportIsActive As Boolean = AmaState.MaxSupportDate >= Date.Now
+            Dim supportIsActive As Boolean = WorkspaceState.MaxSupportDate >= Date.Now
             Dim jsonModel = New OBVEVO.Domain.Search.SearchSettings() With {
                 .Token = token,
                 .SearchUrl = searchUrl,

@@ -55,8 +55,8 @@ Partial Public Class RegisterExchangeProcedureForm
     ''' counts as active while MaxSupportDate is still in the future.
     ''' </summary>
     Public Function GetSupportIsActive() As Boolean Implements IExternalNewProcedureExchange.GetSupportIsActive
-        AmaState.RefreshSupportInfo()
-        Return AmaState.MaxSupportDate >= DateTime.Now
+        WorkspaceState.RefreshSupportInfo()
+        Return WorkspaceState.MaxSupportDate >= DateTime.Now
     End Function
 
     Public Function GetIsTrial() As Boolean Implements IExternalNewProcedureExchange.GetIsTrial
@@ -83,7 +83,7 @@ Partial Public Class RegisterExchangeProcedureForm
     End Function
 
     Public Function GetUserDataExchangeSettings() As String Implements IExternalNewProcedureExchange.GetUserDataExchangeSettings
-        Dim uds As OBVEVO.Data.UserDS = OBVEVO.Data.BO.UserBO.GetById(AmaState.CurrentManager.Id)
+        Dim uds As OBVEVO.Data.UserDS = OBVEVO.Data.BO.UserBO.GetById(WorkspaceState.CurrentUser.Id)
         If uds.User.Count > 0 Then
             Dim stringOldSettings As String = ""
             ' A null column becomes an empty string before deserializing.
@@ -106,7 +106,7 @@ Partial Public Class RegisterExchangeProcedureForm
 
     Public Sub ShowActivateSupportForm() Implements IExternalNewProcedureExchange.ShowActivateSupportForm
         LicenseManager3.OpenRsitBuyPage()
-        AmaState.RefreshSupportInfo()
+        WorkspaceState.RefreshSupportInfo()
         ' The page is reloaded after the purchase page so it reads the refreshed support state.
         WebBrowser.Navigate(PathHelper.ExchangeNewProcedureHtmlPath)
         SetContextMenuItemForInputElement()

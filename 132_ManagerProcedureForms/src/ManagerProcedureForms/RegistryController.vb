@@ -120,7 +120,7 @@ Public Class RegistryController
             ' The permission check runs only in the ProPlus edition. In every other edition the
             ' method always returns True.
             If (Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(
-                    Global.ManagerProcedureForms.AmaState.CurrentManager, MyBase.AMAState.ProjectGroup, operation)) Then
+                    Global.CreditorClaims.WorkspaceState.CurrentUser, MyBase.AMAState.ProjectGroup, operation)) Then
 
                 Alert.Warning(MyBase.AMAState.MainForm, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Return False
@@ -235,7 +235,7 @@ Public Class RegistryController
     Private Sub MassRepaymentClaims()
         Try
             If (Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(
-                   Global.ManagerProcedureForms.AmaState.CurrentManager, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+                   Global.CreditorClaims.WorkspaceState.CurrentUser, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
 
                 Alert.Warning(Nothing, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Return
@@ -419,7 +419,7 @@ Public Class RegistryController
 
         Try
             If (Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(
-                    Global.ManagerProcedureForms.AmaState.CurrentManager, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+                    Global.CreditorClaims.WorkspaceState.CurrentUser, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
 
                 Alert.Warning(Nothing, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Return
@@ -430,7 +430,7 @@ Public Class RegistryController
             Return
         End Try
 
-        Dim form As New CreditorRegistryForm(Me.AMAState.ManProcId, Global.ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, Global.ManagerProcedureForms.AmaState.CurrentManager.Id)
+        Dim form As New CreditorRegistryForm(Me.AMAState.ManProcId, Global.CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, Global.CreditorClaims.WorkspaceState.CurrentUser.Id)
         form.ShowDialog()
     End Sub
 
@@ -438,7 +438,7 @@ Public Class RegistryController
 
         Try
             If (Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(
-                    Global.ManagerProcedureForms.AmaState.CurrentManager, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+                    Global.CreditorClaims.WorkspaceState.CurrentUser, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
 
                 Alert.Warning(Nothing, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Return
@@ -473,7 +473,7 @@ Public Class RegistryController
 
         Try
             If (Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(
-                    Global.ManagerProcedureForms.AmaState.CurrentManager, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+                    Global.CreditorClaims.WorkspaceState.CurrentUser, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
 
                 Alert.Warning(Nothing, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Return
@@ -521,7 +521,7 @@ Public Class RegistryController
     Public Sub ImportCreditors(ByVal queue As Byte, ByVal part As Byte)
         Try
             If (Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(
-                    Global.ManagerProcedureForms.AmaState.CurrentManager, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
+                    Global.CreditorClaims.WorkspaceState.CurrentUser, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)) Then
 
                 Alert.Warning(Nothing, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Return
@@ -570,7 +570,7 @@ Public Class RegistryController
             ' This check needs Update. DoCommand has already checked Create before calling this
             ' method, so running the check requires both permissions.
             If (Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(
-                    Global.ManagerProcedureForms.AmaState.CurrentManager, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Update)) Then
+                    Global.CreditorClaims.WorkspaceState.CurrentUser, MyBase.AMAState.ProjectGroup, AppCommands.CommonEmployer.Update)) Then
 
                 Alert.Warning(Nothing, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
                 Return

@@ -58,7 +58,7 @@ Namespace ManagerProcedureForms
                 searchUrl = String.Format("{0}", OBVEVO.Common.Settings.Instance.ALinkAnalytics)
                 ' Support counts as active up to and including MaxSupportDate, compared with local
                 ' time.
-                Dim actual As Boolean = AmaState.MaxSupportDate >= DateTime.Now
+                Dim actual As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now
 
                 result = JsonConvert.SerializeObject(New SearchSettings() With {
                                                          .Token = token,

@@ -95,7 +95,7 @@ Public Class ReportLauncher
         If procedureId <> Nothing AndAlso CheckProcedureState(procedureId, owner) Then
             ShowClaimHistoryWarning(procedureId, owner)
 
-            Using dialog As New ManagerReportPreviewForm2(procedureId, AmaState.CurrentManager.Id)
+            Using dialog As New ManagerReportPreviewForm2(procedureId, WorkspaceState.CurrentUser.Id)
                 ' Sent before the dialog is shown, so the use is counted even if the user cancels.
                 SendStatistic(procedureTypeId)
 
@@ -117,8 +117,8 @@ Public Class ReportLauncher
             ' the system clock.
             Dim bridge = New ReportPreviewBridge(New AMATimeProvider(OBVEVO.Common.Settings.Instance.ManagerReportDateTime))
             Dim reportDao As New MassReportDAO(OBVEVO.Data.DB.g_Connection)
-            Dim reportController As New MassReportController(reportDao, OBVEVO.Common.Common.g_IsProPlus, AmaState.CurrentManager.Id, AmaState.CurrentManagerId, bridge)
-            Using dialog As New ManagerReportPreviewForm(procedureId, AmaState.CurrentManager.Id, reportController, creditorClaim)
+            Dim reportController As New MassReportController(reportDao, OBVEVO.Common.Common.g_IsProPlus, WorkspaceState.CurrentUser.Id, WorkspaceState.CurrentManagerId, bridge)
+            Using dialog As New ManagerReportPreviewForm(procedureId, WorkspaceState.CurrentUser.Id, reportController, creditorClaim)
                 If dialog.ShowDialog(owner) = DialogResult.OK AndAlso String.IsNullOrEmpty(dialog._requestedSection) = False Then
                     OpenSection(dialog._requestedSection)
                 End If

@@ -493,9 +493,9 @@ Public Class ReportPreviewBridge
     End Sub
 
     Public Function GetSupportIsActive() As Boolean Implements GARTARO.MassReport.Interfaces.IReportPreviewBridge.GetSupportIsActive
-        AmaState.nks()
+        WorkspaceState.nks()
         ' Only dates are compared, so support counts as active through the whole of its last day.
-        Return AmaState.MaxSupportDate.Date >= DateTime.Now.Date
+        Return WorkspaceState.MaxSupportDate.Date >= DateTime.Now.Date
     End Function
 
     Public Sub ShowInactiveSupportWarning(owner As IWin32Window) Implements GARTARO.MassReport.Interfaces.IReportPreviewBridge.ShowInactiveSupportWarning
@@ -508,7 +508,7 @@ Public Class ReportPreviewBridge
         Try
             Dim dao = New GARTARO.MassReport.Data.MassReportDAO(OBVEVO.Data.DB.g_Connection)
             Dim folderPath = IO.Path.Combine(GetProcedureFolderPath(report.ManProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.ПриложенныеДокументыАУ))
-            Dim controller = New GARTARO.MassReport.Core.Controllers.AttachedDocsArbitrController(Me, dao, AmaState.CurrentManager.Id, folderPath)
+            Dim controller = New GARTARO.MassReport.Core.Controllers.AttachedDocsArbitrController(Me, dao, WorkspaceState.CurrentUser.Id, folderPath)
             Dim factory = New GARTARO.MassReport.Forms.FormAttachedDocsArbitrFactory(controller)
             Using form = factory.Create(report)
                 Return form.ShowDialog(owner) = DialogResult.OK
@@ -544,7 +544,7 @@ Public Class ReportPreviewBridge
                 Dim dictionaryId = GetDictionaryId(managerProcedure.procedure_id)
                 ' The current user's manager id is passed separately from the manager that owns
                 ' the procedure.
-                Dim managerId = AmaState.CurrentManager.Id
+                Dim managerId = WorkspaceState.CurrentUser.Id
                 Dim generator As OBVEVO.Reports.BaseGenerator = New OBVEVO.Reports.DocumentGenerator(PetitionTemplateId, manProcId, managerProcedure.manager_id, managerProcedure.procedure_id, managerProcedure.deptor_id, dictionaryId, managerId, False, False)
                 generator.PrepareParameters(PetitionTemplateId)
 
@@ -609,7 +609,7 @@ Public Class ReportPreviewBridge
             Dim daoP = New GARTARO.MassReport.Data.PacketReportsDAO()
             Dim bridge = New ReportsBridge
             'В ProPlus появилось объединение отчётов по базам, поэтому Ид должен быть пустым
-            Dim id = If(OBVEVO.Common.Common.g_IsProPlus, Guid.Empty, AmaState.CurrentManagerId)
+            Dim id = If(OBVEVO.Common.Common.g_IsProPlus, Guid.Empty, WorkspaceState.CurrentManagerId)
             Dim controller = New GARTARO.MassReport.Core.Controllers.PacketReportsController(daoP, bridge, id)
 
             Dim factory = New GARTARO.MassReport.Forms.PacketReportsFormFactory(controller)

@@ -75,10 +75,10 @@ Namespace ManagerProcedureForms
         End Sub
 
         Function GetSupportIsActive() As Boolean Implements GARTARO.MassReport.Interfaces.ReportSentCreditors.IReportSentCreditortsBridge.GetSupportIsActive
-            AmaState.nks()
+            WorkspaceState.nks()
             ' Dates are compared without time, so support stays active through its whole last day.
             ' An end date of today gives True.
-            Return DateTime.Compare(AmaState.MaxSupportDate.Date, DateTime.Now.Date) >= 0
+            Return DateTime.Compare(WorkspaceState.MaxSupportDate.Date, DateTime.Now.Date) >= 0
         End Function
 
         Sub ShowInactiveSupportWarning(owner As System.Windows.Forms.IWin32Window) Implements GARTARO.MassReport.Interfaces.ReportSentCreditors.IReportSentCreditortsBridge.ShowInactiveSupportWarning

@@ -9,12 +9,12 @@ Public Class RetpManUiBridge
     Implements IRetpManUiBridge
 
     Public Function GetCurrentUserId() As Guid Implements IRetpManUiBridge.GetCurrentUserId
-        Return AmaState.CurrentManager.Id
+        Return WorkspaceState.CurrentUser.Id
     End Function
 
     Public Function IsEnterprise() As Boolean Implements IRetpManUiBridge.IsEnterprise
         ' Only an edition string exactly equal to "Enterprise" counts.
-        Return AmaState.ProductEdition = "Enterprise"
+        Return WorkspaceState.ProductEdition = "Enterprise"
     End Function
 
     Public Function GetToken() As String Implements IRetpManUiBridge.GetToken
@@ -31,7 +31,7 @@ Public Class RetpManUiBridge
     End Function
 
     Public Function GetProductEdition() As String Implements IRetpManUiBridge.GetProductEdition
-        Return AmaState.ProductEdition
+        Return WorkspaceState.ProductEdition
     End Function
 
     Public Sub PostEfrsbTradeDraft(deptorId As Guid, folderId As Guid, manProcId As Guid, messageSchedule As String, owner As IWin32Window) Implements IRetpManUiBridge.PostEfrsbTradeDraft

@@ -261,7 +261,7 @@ Public Class RussianPostHelper
    ''' <returns>токен программы в Почта России</returns> 
    Private Shared Function GetApiToken() As String
       Dim token = String.Empty
-      Dim managerDS = ManagerBO.GetById(AmaState.CurrentManagerId)
+      Dim managerDS = ManagerBO.GetById(WorkspaceState.CurrentManagerId)
       If managerDS.Manager.Count > 0 AndAlso managerDS.Manager(0).russian_post_token <> String.Empty Then
          ' The stored token is encrypted. A missing manager row or an empty column gives an empty
          ' token.
@@ -276,7 +276,7 @@ Public Class RussianPostHelper
    ''' <returns>токен пользователя в Почта России</returns>
    Private Shared Function GetUserToken() As String
       Dim token = String.Empty
-      Dim managerDS = ManagerBO.GetById(AmaState.CurrentManagerId)
+      Dim managerDS = ManagerBO.GetById(WorkspaceState.CurrentManagerId)
       If managerDS.Manager.Count > 0 AndAlso managerDS.Manager(0).russian_post_login <> String.Empty AndAlso managerDS.Manager(0).russian_post_password <> String.Empty Then
          ' Builds a "login:password" pair in UTF-8 and encodes it in Base64. For example, login
          ' "a" and password "b" give "a:b", which becomes "YTpi". The password is stored encrypted
@@ -304,13 +304,13 @@ Public Class RussianPostHelper
    ''' <param name="owner"></param>
    ''' <returns></returns>
    Public Shared Function EnsureAuthorized(owner As IWin32Window) As Boolean
-      Dim managerDS = ManagerBO.GetById(AmaState.CurrentManagerId)
+      Dim managerDS = ManagerBO.GetById(WorkspaceState.CurrentManagerId)
       If managerDS.Manager.Count > 0 Then
          ' Checks the stored values before decryption. If any one of the three is empty, the user
          ' is asked to fill them in.
          If managerDS.Manager(0).russian_post_password = String.Empty OrElse managerDS.Manager(0).russian_post_login = String.Empty OrElse managerDS.Manager(0).russian_post_token = String.Empty Then
             If Alert.YesNo(owner, "Для работы с Почтой России необходимо заполнить данные для авторизации. " & vbCrLf & vbCrLf & "Заполнить данные?") Then
-               Dim new_form As Form = New ManagerPropertiesForm(AmaState.CurrentManagerId, False)
+               Dim new_form As Form = New ManagerPropertiesForm(WorkspaceState.CurrentManagerId, False)
                ' Tokens are reapplied only when the properties dialog closes with OK. If it is
                ' cancelled, the earlier tokens stay set.
                If new_form.ShowDialog() = DialogResult.OK Then ApplyTokens()
@@ -340,7 +340,7 @@ Public Class RussianPostHelper
          Return False
       Else
          ' Also requires supported registration and not the lite edition.
-         If AmaState.GetStatusRegistred = StatusRegistred.IsSupported AndAlso Not Common.g_IsLite Then
+         If WorkspaceState.GetStatusRegistred = StatusRegistred.IsSupported AndAlso Not Common.g_IsLite Then
             Return True
          Else
             Return False

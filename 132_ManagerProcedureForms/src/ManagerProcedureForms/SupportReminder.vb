@@ -13,7 +13,7 @@ Namespace ManagerProcedureForms
             Get
                 ' For example, support ending on the 31st gives a reminder on the 26th, at the
                 ' same time of day as MaxSupportDate.
-                Return AmaState.MaxSupportDate.AddDays(-DaysBeforeSupportEnd)
+                Return WorkspaceState.MaxSupportDate.AddDays(-DaysBeforeSupportEnd)
             End Get
         End Property
 
@@ -21,7 +21,7 @@ Namespace ManagerProcedureForms
 
             ' Other registration states get no reminder, and an existing reminder is left
             ' unchanged.
-            If AmaState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.IsSupported Then
+            If WorkspaceState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.IsSupported Then
                 Dim checkList As List(Of GARTARO.Domain.Appointment) = AppointmentBO.GetAppointmentsWithTypes(New GARTARO.Domain.AppointmentType() {GARTARO.Domain.AppointmentType.SupportEndWaring})
                 If checkList IsNot Nothing AndAlso checkList.Count > 0 Then
                     ' Only the first reminder found is kept in step. It is rewritten only when the
@@ -47,10 +47,10 @@ Namespace ManagerProcedureForms
             appointment.Type = CInt(GARTARO.Domain.AppointmentType.SupportEndWaring)
             appointment.IsUnread = True
             appointment.UpdatedDate = DateTime.Now
-            Dim histories As List(Of GARTARO.Domain.TaskHistory) = TaskHistoryHelper.CreateHistoryItem(AmaState.CurrentManager)
+            Dim histories As List(Of GARTARO.Domain.TaskHistory) = TaskHistoryHelper.CreateHistoryItem(WorkspaceState.CurrentUser)
             appointment.Histories = histories
-            appointment.AuthorID = AmaState.CurrentManager.Id
-            appointment.AssigneeId = AmaState.CurrentManager.Id
+            appointment.AuthorID = WorkspaceState.CurrentUser.Id
+            appointment.AssigneeId = WorkspaceState.CurrentUser.Id
             appointment.TaskStatus = GARTARO.Domain.Entity.TaskState.Planned
             AppointmentBO.CreateAppointment(appointment, Nothing)
         End Sub

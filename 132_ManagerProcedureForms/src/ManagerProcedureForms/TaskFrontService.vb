@@ -72,7 +72,7 @@ Public Class TaskFrontService
     Public Function GetProceduresJson() As String
         Try
 
-            Dim userID As Guid = AmaState.CurrentManagerId
+            Dim userID As Guid = WorkspaceState.CurrentManagerId
 
             If userID = Guid.Empty Then Return String.Empty
             Dim ManagerProcedureListDataTable = ManagerProcedureBO.GetByManagerId(userID, Nothing)
@@ -263,8 +263,8 @@ Public Class TaskFrontService
         Dim DataTransferSettings As New DataTransferSettings
         Dim procedures = СоздатьСписокПроцедур(managerProcedureId)
         DataTransferSettings.AMAVersion = Settings.Instance.PRODUCT_VERSION_FULL.ToString()
-        DataTransferSettings.ManagerId = AmaState.CurrentManagerId
-        DataTransferSettings.UserId = AmaState.CurrentManager.Id
+        DataTransferSettings.ManagerId = WorkspaceState.CurrentManagerId
+        DataTransferSettings.UserId = WorkspaceState.CurrentUser.Id
         DataTransferSettings.SaveCourtDocs = False
         DataTransferSettings.GetCourtDates = False
         DataTransferSettings.AddElrolorOutcomes = False
@@ -281,7 +281,7 @@ Public Class TaskFrontService
         DataTransferSettings.Procedures = procedures
         DataTransferSettings.Token = license_id
         DataTransferSettings.ContractNumber = LicenseManager2.ContractNumber
-        DataTransferSettings.ProductEdition = AmaState.ProductEdition
+        DataTransferSettings.ProductEdition = WorkspaceState.ProductEdition
         DataTransferSettings.SendKmForBidding = False
         DataTransferSettings.IsSendDebtorsDebt = False
         DataTransferSettings.LoadControlPersons = False
@@ -349,7 +349,7 @@ Public Class TaskFrontService
             IIf(task.Статус = Статус.Отмечена_выполненной, "отмечена как выполненная", "отмечена как пропущенная")
         Dim log As LogsController = New LogsController()
         log.AddLogsToRow(String.Empty, "Фронт задач", Guid.NewGuid(), task.Комментарий,
-                         message, AmaState.CurrentManager.Id, New Guid(task.ПроцедураID))
+                         message, WorkspaceState.CurrentUser.Id, New Guid(task.ПроцедураID))
         ' AddLogsToRow only stages the entry; it is written to the database here.
         log.SaveLogsToDB(Nothing)
     End Sub

@@ -7,7 +7,7 @@ Namespace ManagerProcedureForms
     ''' selected.
     ''' </summary>
     Public Class TemplateFormState
-        Inherits AmaState
+        Inherits WorkspaceState
 
         Public Sub New(view As IView)
             MyBase.New(view)

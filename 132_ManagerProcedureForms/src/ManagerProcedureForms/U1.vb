@@ -22,7 +22,7 @@ Public Class SectionItem
         End Get
     End Property
 
-    Protected ReadOnly Property AMAState() As AmaState
+    Protected ReadOnly Property AMAState() As WorkspaceState
         Get
             ' DirectCast throws if the controller instance is not a MainController.
             Return DirectCast(AMABaseController.Instance, MainController).AMAState

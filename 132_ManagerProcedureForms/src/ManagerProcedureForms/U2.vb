@@ -83,7 +83,7 @@ Public Class LookupFilterBase
     Protected Sub LoadContextIds()
         If TypeOf AMABaseController.Instance Is MainController Then
             ManProcId = DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId
-            ManagerID = AmaState.CurrentManagerId
+            ManagerID = WorkspaceState.CurrentManagerId
             DeptorID = DirectCast(AMABaseController.Instance, MainController).AMAState.DebtorID
             ProcedureID = DirectCast(AMABaseController.Instance, MainController).AMAState.ProcedureID
         End If

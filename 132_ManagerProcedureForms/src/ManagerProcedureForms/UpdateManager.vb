@@ -25,7 +25,7 @@ Public Class UpdateManager
 
     Public Sub CheckForUpdate()
         Try
-            Dim updateVersion As String = FindVersionForDate(AmaState.MaxSupportDate)
+            Dim updateVersion As String = FindVersionForDate(WorkspaceState.MaxSupportDate)
             Dim isNeedUpdate As Boolean = False
             If Not String.IsNullOrEmpty(updateVersion) Then
                 isNeedUpdate = IsNewerVersion(updateVersion, GetProductVersion)

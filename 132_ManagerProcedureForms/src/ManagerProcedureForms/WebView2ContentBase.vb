@@ -127,7 +127,7 @@ Namespace ManagerProcedureForms
                 Return
             End If
 
-            Dim manager As ManagerDS = BO.ManagerBO.GetById(Global.ManagerProcedureForms.AmaState.CurrentManagerId)
+            Dim manager As ManagerDS = BO.ManagerBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId)
             Dim managerInn = String.Empty
             If manager.Manager.Count > 0 Then
                 managerInn = manager.Manager(0).inn
@@ -344,7 +344,7 @@ Namespace ManagerProcedureForms
                 Return True
             End If
             Dim operationName = GARTARO.Common.CS.AppCommands.CommonEmployer.Create
-            Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, operationName)
+            Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, operationName)
         End Function
 
     End Class

@@ -29,7 +29,7 @@ Public Class WorkCalendarUpdater
             Dim datamartServiceUrl = $"{OBVEVO.Common.Settings.Instance.DataMartLink}/api.php"
             Dim datamartClient As New gartaro.datamart.Client(datamartServiceUrl)
             Dim authHelper As New Interop.Datamart.DatamartAuthHelper(OBVEVO.Data.DB.g_Connection)
-            Dim isAuthorized As Boolean = authHelper.TryAuthBySettings(datamartClient, AmaState.CurrentManagerId, license_id, contractNumber, OBVEVO.Common.Common.g_IsProPlus)
+            Dim isAuthorized As Boolean = authHelper.TryAuthBySettings(datamartClient, WorkspaceState.CurrentManagerId, license_id, contractNumber, OBVEVO.Common.Common.g_IsProPlus)
             If isAuthorized Then
                 ' The file storage path is set before every update call.
                 gartaro.datamart.Рабочие_календари.Использовать_путь_к_файловому_хранилищу(OBVEVO.Common.Settings.Instance.AConnectedFMRoot)

@@ -42,7 +42,7 @@ Partial Public Class WorkersPacketRequestForm
     Private managerProcedureRow As ManagerProcedureDS.ManagerProcedureRow
     Private backgroundWorkerLetter As BackgroundWorker
 
-    Private ReadOnly Property CurrentState() As AmaState
+    Private ReadOnly Property CurrentState() As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
@@ -308,11 +308,11 @@ Partial Public Class WorkersPacketRequestForm
 
                 ' Logged under the procedure currently selected in the main window, with the
                 ' current manager, who may be empty.
-                AddInfoToLogAboutGenerationDocument(CurrentState.ManProcId, AmaState.CurrentManager?.Id, fileNameU, filePath, Guid.Empty, Logs.ActionType.Generate, Logs.SectionType.WorkersPacketRequest, "Document")
+                AddInfoToLogAboutGenerationDocument(CurrentState.ManProcId, WorkspaceState.CurrentUser?.Id, fileNameU, filePath, Guid.Empty, Logs.ActionType.Generate, Logs.SectionType.WorkersPacketRequest, "Document")
             Else
                 ComBO.OpenWordDocument(wordFilePath, True, False, False, False, False, "")
 
-                AddInfoToLogAboutGenerationDocument(CurrentState.ManProcId, AmaState.CurrentManager?.Id, fileNameU, wordFilePath, Guid.Empty, Logs.ActionType.Generate, Logs.SectionType.WorkersPacketRequest, "Document")
+                AddInfoToLogAboutGenerationDocument(CurrentState.ManProcId, WorkspaceState.CurrentUser?.Id, fileNameU, wordFilePath, Guid.Empty, Logs.ActionType.Generate, Logs.SectionType.WorkersPacketRequest, "Document")
             End If
         Catch err As UnauthorizedAccessException
             Alert.Warning(Me, err.Message)
@@ -1018,7 +1018,7 @@ Partial Public Class WorkersPacketRequestForm
     Private Sub WriteToLog(madpouto As MailOutDS, moutrowt As MailOutDS.MailOutRow)
         Dim logController = New LogsController()
         ' Logged under the current manager, who must be set, and this form's procedure.
-        logController.AddLogsToRow(moutrowt, "Создана запись ", GetShortDescription(moutrowt), AmaState.CurrentManager.Id, managerProcId)
+        logController.AddLogsToRow(moutrowt, "Создана запись ", GetShortDescription(moutrowt), WorkspaceState.CurrentUser.Id, managerProcId)
         logController.SaveLogsToDB(Nothing)
     End Sub
 

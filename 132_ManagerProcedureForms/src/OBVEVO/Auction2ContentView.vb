@@ -100,7 +100,7 @@ Public Class Auction2ContentView
         End If
 
         If countDebtorsWithSameINN <= 1 Then
-            Dim arbitr As ManagerDS = ManagerBO.GetById(ManagerProcedureForms.AmaState.CurrentManagerId)
+            Dim arbitr As ManagerDS = ManagerBO.GetById(CreditorClaims.WorkspaceState.CurrentManagerId)
             Dim innM = String.Empty
             If arbitr.Manager.Count > 0 Then
                 innM = arbitr.Manager(0).inn
@@ -111,7 +111,7 @@ Public Class Auction2ContentView
             If token Is Nothing Then token = String.Empty
 
             Dim Ver As String = Common.Settings.Instance.PRODUCT_VERSION
-            Dim Edition As String = ManagerProcedureForms.AmaState.ProductEdition
+            Dim Edition As String = CreditorClaims.WorkspaceState.ProductEdition
 
             Dim retpUrl As String = Common.Settings.Instance.RetpLink
             ' Only OGRN and SNILS are escaped here. For example, an OGRN containing a space is
@@ -240,7 +240,7 @@ Public Class Auction2ContentView
                     If Not String.IsNullOrWhiteSpace(jsonTxt) Then
                         ' Manager, debtor and procedure come from application state, not from the
                         ' request.
-                        auctionCtrl.DoPostDraftTenderAnnouncementOnEFRSBAsync(jsonTxt, ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, requestId, callbackName, browser, requestUrl)
+                        auctionCtrl.DoPostDraftTenderAnnouncementOnEFRSBAsync(jsonTxt, CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, requestId, callbackName, browser, requestUrl)
                         wasActionInProcess = True
                     End If
 
@@ -574,7 +574,7 @@ Public Class Auction2ContentView
             Return True
         End If
 
-        Return PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)
+        Return PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)
     End Function
 
 #End Region ' Methods

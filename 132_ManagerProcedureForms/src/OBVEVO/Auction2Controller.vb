@@ -618,7 +618,7 @@ Namespace OBVEVO
                                 messageText.AppendLine($"Расположение документа «{docNameDoc}».")
                                 actLoggerDbModel = ActionLogController.GetDbModel(
                                         AMAState.ManProcId,
-                                        ManagerProcedureForms.AmaState.CurrentManager.Id,
+                                        CreditorClaims.WorkspaceState.CurrentUser.Id,
                                         "Генерация документа",
                                         "Документы",
                                         messageText.ToString(),
@@ -787,9 +787,9 @@ Namespace OBVEVO
                                  Dim debtorDAO = New AuctionDebtorDuplicateDAO(conn)
                                  Try
                                      If Common.Common.g_IsProPlus Then
-                                         res = debtorDAO.GetDebtorsDuplicatesByUser(inn, ManagerProcedureForms.AmaState.CurrentManager.Id)
+                                         res = debtorDAO.GetDebtorsDuplicatesByUser(inn, CreditorClaims.WorkspaceState.CurrentUser.Id)
                                      Else
-                                         res = debtorDAO.GetGetDebtorsDuplicatesByManager(inn, ManagerProcedureForms.AmaState.CurrentManagerId)
+                                         res = debtorDAO.GetGetDebtorsDuplicatesByManager(inn, CreditorClaims.WorkspaceState.CurrentManagerId)
                                      End If
                                  Catch ex As Exception
                                      Throw New ApplicationException("Раздел торгов RETP - Не удалось загрузить список дублирующихся должников по ИНН.")

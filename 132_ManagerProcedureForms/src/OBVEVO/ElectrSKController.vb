@@ -114,11 +114,11 @@ Namespace OBVEVO
         End Function
 
         Private Function Manager() As АУ
-            Dim dsManager = ManagerBO.GetById(ManagerProcedureForms.AmaState.CurrentManagerId)
+            Dim dsManager = ManagerBO.GetById(CreditorClaims.WorkspaceState.CurrentManagerId)
             Dim AmaManager As New valvinia.[mod].АУ()
             Dim contactDS As ManagerDS.ManagerRow = dsManager.Manager.FirstOrDefault()
             If contactDS Is Nothing Then
-                _log.Warn($"Не получилось найти управляющего id={ManagerProcedureForms.AmaState.CurrentManagerId}")
+                _log.Warn($"Не получилось найти управляющего id={CreditorClaims.WorkspaceState.CurrentManagerId}")
                 Return AmaManager
             End If
 

@@ -302,7 +302,7 @@ Public Class ElectroSKContentView
             Return True
         End If
         Dim operation As String = AppCommands.CommonEmployer.Create
-        Return PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, Me.AMAState.ProjectGroup, operation)
+        Return PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, operation)
     End Function
 End Class
 End Namespace

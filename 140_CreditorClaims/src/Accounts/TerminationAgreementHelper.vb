@@ -40,8 +40,8 @@ Namespace Accounts
                 ' Statistics are sent only on OK. Any other result returns Nothing.
                 If taForm.DialogResult = Windows.Forms.DialogResult.OK Then
                     ' Throws InvalidCastException if the base controller does not implement
-                    ' IAmaController.
-                    CType(OBVEVO.UIBase.AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Termination_agreement, Nothing)
+                    ' MainController.
+                    CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Termination_agreement, Nothing)
                     Return taForm.GetTerminationAgreementModel
                 Else
                     Return Nothing

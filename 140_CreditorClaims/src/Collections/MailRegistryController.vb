@@ -490,7 +490,7 @@ Public Class MailRegistryController
                         Return True
 
                     Case FormCustomDialog.CustomDialogResults.Inner
-                        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Datamart.Correspondence, Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Datamart.Correspondence, Nothing)
                         Return True
 
                     Case Else

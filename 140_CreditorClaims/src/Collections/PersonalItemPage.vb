@@ -138,7 +138,7 @@ Public Class PersonalItemPage
         ' item would make CreateIncomeForIG exit at once and no income would be offered for this
         ' sale.
         transaction = Nothing
-        If (itm.IsExcluded) Then CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CEO_utility, Nothing)
+        If (itm.IsExcluded) Then CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.CEO_utility, Nothing)
         ' Accounts receivable store their data in the DebtorsDebtItem shape. Every other group
         ' uses PersonalPropertySale.
         If itm.GroupId <> PersonalPropertyGroupsHelper.ACCOUNTS_RECEIVABLE_GROUP Then
@@ -188,7 +188,7 @@ Public Class PersonalItemPage
                 CreateIncomeForIG(propertyItem.SaleAmount, itm.ItemId.ToString(), hasMortgage, title, comment)
             End If
             If propertyItem.OwnedByMortgagee Then
-                CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(DMStatisticSections.PP_pledger_object, Nothing)
+                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PP_pledger_object, Nothing)
             End If
         Else
             Dim propertyItem As DebtorsDebtItem = JsonConvert.DeserializeObject(Of DebtorsDebtItem)(itm.ItemInfo)
@@ -208,10 +208,10 @@ Public Class PersonalItemPage
                 CreateIncomeForIG(propertyItem.SaleAmount, itm.ItemId.ToString(), hasMortgage, title, comment)
             End If
             If propertyItem.AccountsReceivableStatus = AccountsReceivableStatuses.Operated Then
-                CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(DMStatisticSections.PP_dz_operated, Nothing)
+                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PP_dz_operated, Nothing)
             End If
             If propertyItem.NotIncluded Then
-                CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(DMStatisticSections.PPExclusionFromIg, Nothing)
+                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PPExclusionFromIg, Nothing)
             End If
         End If
         SendAddNewIgPersonalItemEvent()
@@ -224,7 +224,7 @@ Public Class PersonalItemPage
     ''' "mortgagee" entry whose ClaimId is not empty.
     ''' </summary>
     Private Sub SaveDatamartStatistic(item As PersonalPropertyItem)
-        Dim dmUtils As CreditorClaims.IAmaController = CType(AMABaseController.Instance, CreditorClaims.IAmaController)
+        Dim dmUtils As ManagerProcedureForms.MainController = CType(AMABaseController.Instance, ManagerProcedureForms.MainController)
         dmUtils.DoSendStatisticToDatamart(DMStatisticSections.PP_byn_object, Nothing)
         Dim itemInfo = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(item.ItemInfo)
         If itemInfo.ContainsKey("mortgagee") Then
@@ -300,12 +300,12 @@ Public Class PersonalItemPage
         If itm.GroupId <> PersonalPropertyGroupsHelper.ACCOUNTS_RECEIVABLE_GROUP Then
             Dim propertyItem As PersonalPropertySale = JsonConvert.DeserializeObject(Of PersonalPropertySale)(itm.ItemInfo)
             If propertyItem.OwnedByMortgagee Then
-                CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(DMStatisticSections.PP_pledger_object, Nothing)
+                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PP_pledger_object, Nothing)
             End If
         Else
             Dim propertyItem As DebtorsDebtItem = JsonConvert.DeserializeObject(Of DebtorsDebtItem)(itm.ItemInfo)
             If propertyItem.AccountsReceivableStatus = AccountsReceivableStatuses.Operated Then
-                CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(DMStatisticSections.PP_dz_operated, Nothing)
+                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PP_dz_operated, Nothing)
             End If
         End If
         Return _controller.UpdatePersonalPropertyItem(itm, oldItem)
@@ -323,7 +323,7 @@ Public Class PersonalItemPage
         If totalPrice = 0 Then Exit Sub
 
         If Common.Alert.YesNo(Nothing, "Зарегистрировать доход от продажи объекта?") Then
-            CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(DMStatisticSections.PP_take_money_for_sold_obj, Nothing)
+            CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PP_take_money_for_sold_obj, Nothing)
             Dim bridge As New CreditorClaims.SaleObjectKmBridge()
             ' The item id becomes the link to the account record. That is how later lookups by
             ' item id find this income.
@@ -486,7 +486,7 @@ Public Class PersonalItemPage
     ''' is kept.
     ''' </summary>
     Public Function OpenReasonForExcluded(reason As String) As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.PersonalItem.IExternalPersonalItem.OpenReasonForExcluded
-        CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(DMStatisticSections.PPExclusionFromIgReason, Nothing)
+        CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PPExclusionFromIgReason, Nothing)
         Dim form = New FormReasonForObjectExclusion(reason, AMAState.ManProcId)
         If form.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             Return form.ReasonForExclusion
@@ -555,7 +555,7 @@ Public Class PersonalItemPage
             Dim linkForm As Form = New OBVEVO.Common.FormMessageboxWithLink()
             linkForm.ShowDialog()
             If linkForm.DialogResult = DialogResult.Ignore Then
-                CType(AMABaseController.Instance, CreditorClaims.IAmaController).i3()
+                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).i3()
             End If
         End If
 
@@ -812,7 +812,7 @@ Public Class PersonalItemPage
                 itemList.Add(New AttachedFile2(GetAttacedFilesPath, file.FileName))
             Next
 
-            CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(DMStatisticSections.IP_item_add_file, Nothing)
+            CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.IP_item_add_file, Nothing)
             SendAddFileEvent()
 
             Return JsonConvert.SerializeObject(itemList)

@@ -60,7 +60,7 @@ Public Class AccountGroupForm
 
     Public Function CreateDebtorBankAccount() As String
         Dim bridge = New DebtorAccountBridge()
-        Dim manProcId = DirectCast(AMABaseController.Instance, IAmaController).AMAState.ManProcId
+        Dim manProcId = DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId
         Dim form = New FormDebtorAccount(_reportDate, _balanceDate, bridge, _accountDataSet, manProcId, _contextId, WorkspaceState.CurrentUser.Id, False, False, False)
         ' NewRow only creates a detached row, so the data set gains no row here.
         Dim debtorAccount As DeptorAccountDS.DeptorAccountRow = CType(_accountDataSet.DeptorAccount.NewRow(), DeptorAccountDS.DeptorAccountRow)
@@ -92,11 +92,11 @@ Public Class AccountGroupForm
     ''' </summary>
     Private Sub AccountGroupForm_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         SendProcedureAnalytics()
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.AccountGroup, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.AccountGroup, Nothing)
     End Sub
 
     Public Sub SendProcedureAnalytics()
-        Dim procedureType = DBCommon.GetProcedureType(DirectCast(AMABaseController.Instance, IAmaController).AMAState.ProcedureID, Nothing)
+        Dim procedureType = DBCommon.GetProcedureType(DirectCast(AMABaseController.Instance, MainController).AMAState.ProcedureID, Nothing)
         Dim procedureCode = String.Empty
 
         ' Procedure types not listed send an empty code.

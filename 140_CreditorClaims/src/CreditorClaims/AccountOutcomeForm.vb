@@ -32,7 +32,7 @@ Public Class AccountOutcomeForm
 
     Private ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState
+            Return CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 

@@ -720,7 +720,7 @@ Partial Public Class AccountSummaryView
     ''' The statistics call is made only once InitializeFilters has loaded a debtor.
     ''' </summary>
     Private Sub pnlChangeBalanceDate_CurrentDateChanged(sender As Object, e As EventArgs)
-        Dim statisticsController = CType(AMABaseController.Instance, IAmaController)
+        Dim statisticsController = CType(AMABaseController.Instance, MainController)
         If _prevViewDossierId <> Guid.Empty Then
             statisticsController.A(_inn, _ogrn, _snils, Interop.Datamart.DMStatisticSections.AccountingSummary)
         End If

@@ -197,7 +197,7 @@ Partial Public Class AccountTransactionForm
 
                 selectedAccount = CType(_debtorAccountData.DeptorAccount.NewRow, DeptorAccountDS.DeptorAccountRow)
 
-                Dim manProcId = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState.ManProcId
+                Dim manProcId = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId
 
                 debtorAccountForm = New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, WorkspaceState.MaxSupportDate,
                                                 accountBridge, _debtorAccountData, manProcId, GetManProcRow.deptor_id, WorkspaceState.CurrentUser.Id, False, False, False)

@@ -291,7 +291,7 @@ Partial Public Class AccountTransactionForm
                 End If
             End If
 
-            Dim controller As IAmaController = DirectCast(AMABaseController.Instance, IAmaController)
+            Dim controller As MainController = DirectCast(AMABaseController.Instance, MainController)
             If _dialogSuppressed Then
                 ' Statistics are sent inside the same transaction, so a later rollback discards
                 ' them together with the row.

@@ -368,7 +368,7 @@ Partial Public Class AccountTransactionForm
             Dim LimitationDialog = New CreditorClaimForm(Me._currentClaimId, _manProcId, False, False, False, GetTransactionIdForLinkedClaim)
             LimitationDialog.SelectTabOnLoadForm = LimitationDialog.GetHistTabName
             LimitationDialog.ShowDialog(Me)
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreditorsAccountsLinkedEdit, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreditorsAccountsLinkedEdit, Nothing)
         Else
 
             Dim curRegistryDS = New CreditorRegistryDS

@@ -530,7 +530,7 @@ Partial Public Class AccountTransactionForm
                 Dim frmDebtorTransaction = New AccountTransactionForm(_manProcId, _transactionId, AccountingViewState.AccountingAccount, _accountingType, True, False, True, False, GetCreditorRegistryDS, _contactId, True, Nothing, Nothing, Guid.Empty, False)
 
                 ' Owned by the main form because this form is already hidden.
-                frmDebtorTransaction.ShowDialog(CType(AMABaseController.Instance, IAmaController).AMAState.MainForm)
+                frmDebtorTransaction.ShowDialog(CType(AMABaseController.Instance, MainController).AMAState.MainForm)
 
                 shd = Not frmDebtorTransaction.cbOpenFormDialogCreateClaimCur.Checked
             Else
@@ -538,7 +538,7 @@ Partial Public Class AccountTransactionForm
 
                 Dim frmDebtorTransaction = New AccountTransactionForm(_manProcId, _transactionId, _accountingType, _basingHintShown, True, _hasDebitFlagC, _hasDebitFlagD, _isAmountEdited, GetCreditorRegistryDS, _contactId, True, False, Guid.Empty)
 
-                frmDebtorTransaction.ShowDialog(CType(AMABaseController.Instance, IAmaController).AMAState.MainForm)
+                frmDebtorTransaction.ShowDialog(CType(AMABaseController.Instance, MainController).AMAState.MainForm)
 
                 shd = Not frmDebtorTransaction.cbOpenFormDialogCreateClaimCur.Checked
             End If

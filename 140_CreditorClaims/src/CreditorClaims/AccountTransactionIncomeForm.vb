@@ -23,7 +23,7 @@ Namespace CreditorClaims
 
         Private ReadOnly Property AMAState As WorkspaceState
             Get
-                Return CType(AMABaseController.Instance, IAmaController).AMAState
+                Return CType(AMABaseController.Instance, MainController).AMAState
             End Get
         End Property
 

@@ -16,8 +16,8 @@ Public Class AccountTransactionTransferForm
     Private ReadOnly Property AMAState As WorkspaceState
         Get
             ' Throws InvalidCastException if the controller instance does not implement
-            ' IAmaController.
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            ' MainController.
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 

@@ -231,7 +231,7 @@ Namespace CreditorClaims
         End Sub
 
         Private Sub TemplateDocumentData_CurrentItemChanged(sender As Object, e As EventArgs)
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.ActionWordTemplate, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ActionWordTemplate, Nothing)
         End Sub
 
         Protected Overrides Sub DoPrint()

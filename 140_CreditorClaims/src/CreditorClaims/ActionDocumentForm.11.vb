@@ -274,7 +274,7 @@ Partial Public Class ActionDocumentForm
     End Sub
 
     Private Shared Sub SendDatamartStatistic(section As DMStatisticSections)
-        Dim controller As IAmaController = TryCast(AMABaseController.Instance, IAmaController)
+        Dim controller As MainController = TryCast(AMABaseController.Instance, MainController)
         If controller IsNot Nothing Then
             controller.DoSendStatisticToDatamart(section, Nothing)
         End If
@@ -334,31 +334,31 @@ Partial Public Class ActionDocumentForm
             End If
 
             If IsCurrentItemInGroupFive() Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestRequestForDeposit, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestRequestForDeposit, Nothing)
             End If
 
             If IsCurrentItemInGroupSix() Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestRequest, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestRequest, Nothing)
             End If
 
             If IsCurrentItemInGroupOne() Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestDebtorReestrUpdateRequest, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestDebtorReestrUpdateRequest, Nothing)
             End If
 
             If IsCurrentItemInGroupTwo() Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestCommitteeCreditorsApplication, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestCommitteeCreditorsApplication, Nothing)
             End If
 
             If IsCurrentItemInGroupThree() Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentApplicationRequestLiquidationDone, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentApplicationRequestLiquidationDone, Nothing)
             End If
 
             If _isReportReady Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentTechnicalReport, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentTechnicalReport, Nothing)
             End If
 
             If _emailChanged Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentOperationalReport, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentOperationalReport, Nothing)
             End If
 
             If HasPropsOne Then

@@ -34,8 +34,8 @@ Partial Public Class ActionDocumentForm
     ''' </summary>
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
-            ' The cast throws if the controller instance does not implement IAmaController.
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            ' The cast throws if the controller instance does not implement MainController.
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 

@@ -271,7 +271,7 @@ Partial Public Class ActionDocumentForm
             ' The statistic is sent only for documents marked custom. A null custom value counts
             ' as not custom.
             If Not docrow.IscustomNull() AndAlso docrow.custom Then
-               DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.OpenDocTreeNode, Nothing)
+               DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenDocTreeNode, Nothing)
             End If
 
             Dim RecipientForm As New RecipientsForm(_managerProcedureId)
@@ -303,7 +303,7 @@ Partial Public Class ActionDocumentForm
                ContinueReasonNote = String.Format("Выбрано: {0} {1}", ocontinueReason.SelectedReasonCount, StringUtils.GetNumEnding(ocontinueReason.SelectedReasonCount, New String() {"причина", "причины", "причин"}))
             End If
             v.Cells("value").Value = ContinueReasonNote
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CheckContinueProcedure, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CheckContinueProcedure, Nothing)
          End If
       ElseIf sdataname = "spouse.info" Then
          Dim SpService As New SpouseSelectForm(_managerProcedureId)

@@ -167,7 +167,7 @@ Partial Public Class ActionDocumentForm
                     False, "",
                     _contextObjectId)
 
-                Dim sm As IAmaController = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+                Dim sm As MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
                 sm.DoSendStatisticToDatamart(DMStatisticSections.РД_ОткрытьДокументИзАрхиваДокументов, Nothing)
                 Dim days As Long = GetArchiveAgeDays(genID)
 

@@ -64,7 +64,7 @@ Namespace CreditorClaims
         Public Shared Sub LogDocumentAction(ByVal row As ActionDocumentDS.ActionDocumentRow, ByVal logActionType As ActionType)
 
             Dim employerId = WorkspaceState.CurrentUser.Id
-            Dim manProcId = DirectCast(AMABaseController.Instance, IAmaController).AMAState.ManProcId
+            Dim manProcId = DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId
 
             ' A null row logs nothing, although the user and procedure have already been read.
             If (row Is Nothing) Then

@@ -7,7 +7,7 @@ Public Class SectionNavigator
     Friend ProcedureForm As ActionTemplateForm = Nothing
     Friend ProcedureDialog As TemplateListForm = Nothing
 
-    Public Controller As IAmaController
+    Public Controller As MainController
 
     Public Shared ReadOnly Property Instance() As SectionNavigator
         Get
@@ -18,7 +18,7 @@ Public Class SectionNavigator
     Public Sub New()
     End Sub
 
-    Public Sub SetController(ByVal amaController As IAmaController)
+    Public Sub SetController(ByVal amaController As MainController)
 
         If TypeOf amaController.View Is MainForm2 Then
             Me.Controller = amaController
@@ -31,7 +31,7 @@ Public Class SectionNavigator
     ''' </summary>
     Public Sub NavigateToSection()
 
-        Dim state As WorkspaceState = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState
+        Dim state As WorkspaceState = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
         Dim templateState As TemplateState2 = TryCast(state, TemplateState2)
 
         If TypeOf (templateState) Is TemplateState2 Then

@@ -271,7 +271,7 @@ Public Class ActionLogForm
     Private Sub SendSectionStatistic()
         If cmbSection.SelectedItem IsNot Nothing Then
             Dim section As SectionType = CType(cmbSection.SelectedValue, SectionType)
-            Dim controller As IAmaController = CType(AMABaseController.Instance, IAmaController)
+            Dim controller As MainController = CType(AMABaseController.Instance, MainController)
             Select Case section
                 Case SectionType.Monitoring
                     controller.DoSendStatisticToDatamart(DMStatisticSections.dmSectionElrolorFromJournal, Nothing)
@@ -554,7 +554,7 @@ Public Class ActionLogForm
             cmbProcedure.Items.Add(ReturnInfoText(RowProcedure))
         Next
 
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.dmSectionJournalFromJournal, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.dmSectionJournalFromJournal, Nothing)
         ' FillGridAction runs at 1040, again inside ClearFilter and again inside ColumnSort, so
         ' loading the form queries the log three times.
         ClearFilter(Nothing, Nothing)
@@ -586,7 +586,7 @@ Public Class ActionLogForm
 #End Region
 
     Private Sub ExportToExcel(ByVal sender As Object, ByVal e As EventArgs) Handles btnExportExcel.Click
-        Dim formStat = TryCast(AMABaseController.Instance, IAmaController)
+        Dim formStat = TryCast(AMABaseController.Instance, MainController)
         formStat?.DoSendStatisticToDatamart(DMStatisticSections.dmSectionOpenRecordFromJournal, Nothing)
         Dim actionProcedureDao As New UserActionProcedureDAO
         Dim Rows = (New UserActionLogController(Me, actionProcedureDao)).OpenForm

@@ -11,14 +11,14 @@ Namespace CreditorClaims
 
 #Region "IView Members"
 
-		Private mController As IAmaController = Nothing
+		Private mController As MainController = Nothing
 
 		Public Property Controller() As IController Implements IView.Controller
 			Get
 				Return mController
 			End Get
 			Set(ByVal Value As IController)
-				mController = CType(Value, IAmaController)
+				mController = CType(Value, MainController)
 			End Set
 		End Property
 

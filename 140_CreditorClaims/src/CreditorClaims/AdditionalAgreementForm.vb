@@ -13,7 +13,7 @@ Public Class AdditionalAgreementForm
 
     Protected ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return DirectCast(AMABaseController.Instance, IAmaController).AMAState
+            Return DirectCast(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -396,7 +396,7 @@ Public Class AdditionalAgreementForm
         AMAState.CurrentSection = "RegistryClaimCurSection"
         AMABaseController.Instance.DoCommand("Refresh")
 
-        Dim grid As GridControl = DirectCast(AMABaseController.Instance, IAmaController).AMAState.ContentView.ContentViewState.GridControl.Grid
+        Dim grid As GridControl = DirectCast(AMABaseController.Instance, MainController).AMAState.ContentView.ContentViewState.GridControl.Grid
         grid.SelectedRows.Clear()
         ' Rows are matched by name, sum and date. Claims equal in all three resolve to the same
         ' first row.

@@ -185,7 +185,7 @@ Public Class AdditionalAgreementsForm
             Else
                 Me._agreementsJson = String.Empty
             End If
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.AdditionalContractInfo, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.AdditionalContractInfo, Nothing)
             Me.Close()
         Catch ex As Exception
 

@@ -46,8 +46,8 @@ Namespace CreditorClaims
 		Public Sub OpenEfrsbDocument()
 			Dim doc_id As Guid = Guid.Empty
 			Dim action_id As Guid = Guid.Empty
-			Dim managerProcedureDS = BO.ManagerProcedureBO.GetByManProcId(DirectCast(Me, IAmaController).AMAState.ManProcId)
-			Dim procedure_id = DirectCast(Me, IAmaController).AMAState.ProcedureID
+			Dim managerProcedureDS = BO.ManagerProcedureBO.GetByManProcId(DirectCast(Me, MainController).AMAState.ManProcId)
+			Dim procedure_id = DirectCast(Me, MainController).AMAState.ProcedureID
 			' A stored parent procedure type takes precedence, so a child procedure uses its
 			' parent's notice document.
 			If managerProcedureDS.ManagerProcedure.Count > 0 AndAlso Not managerProcedureDS.ManagerProcedure(0).Isp_parent_idNull Then
@@ -91,7 +91,7 @@ Namespace CreditorClaims
 			End Select
 
 			' The lookup uses AMAState.ProcedureID, not the procedure_id chosen above.
-			doc_t = BO.ActionDocumentBO.GetByDocumentAndProcedure(DirectCast(Me, IAmaController).AMAState.ProcedureID, doc_id)
+			doc_t = BO.ActionDocumentBO.GetByDocumentAndProcedure(DirectCast(Me, MainController).AMAState.ProcedureID, doc_id)
 
 			' No linked document means the procedure uses the old edition of the law; the user is
 			' told and nothing opens.
@@ -122,12 +122,12 @@ Namespace CreditorClaims
 				'сохранена не дата предыдущего собрания
 				'пробег по собраниям с одинаковой датой приводит к сбоям в поиске нужного собрания
 				If GetCurrentAssemblyDate(Me.AssemblyType) <> a.AssemblyDate Then
-					BO.ManagerProcedureBO.SetCurrentAssemblyDate(WorkspaceState.CurrentManagerId, DirectCast(Me, IAmaController).AMAState.ProcedureID, DirectCast(Me, IAmaController).AMAState.DebtorID, a.AssemblyDate, False)
+					BO.ManagerProcedureBO.SetCurrentAssemblyDate(WorkspaceState.CurrentManagerId, DirectCast(Me, MainController).AMAState.ProcedureID, DirectCast(Me, MainController).AMAState.DebtorID, a.AssemblyDate, False)
 					'обновляем идентификатор собрания в зависимости от орграна, созывающего собрание
-					BO.ManagerProcedureBO.SetCurrentAssemblyIdByType(WorkspaceState.CurrentManagerId, DirectCast(Me, IAmaController).AMAState.ProcedureID, DirectCast(Me, IAmaController).AMAState.DebtorID, a.AssemblyID, Me.AssemblyType)
+					BO.ManagerProcedureBO.SetCurrentAssemblyIdByType(WorkspaceState.CurrentManagerId, DirectCast(Me, MainController).AMAState.ProcedureID, DirectCast(Me, MainController).AMAState.DebtorID, a.AssemblyID, Me.AssemblyType)
 				End If
 				' Modal dialog owned by the current view.
-				Dim dms As ActionDocumentForm = New ActionDocumentForm(DirectCast(Me, IAmaController).AMAState.ManProcId, dod.action_id, dod.document_id, CType(Me.View, Form), True, Guid.Empty, Nothing, "")
+				Dim dms As ActionDocumentForm = New ActionDocumentForm(DirectCast(Me, MainController).AMAState.ManProcId, dod.action_id, dod.document_id, CType(Me.View, Form), True, Guid.Empty, Nothing, "")
 				dms.ShowDialog(CType(Me.View, Form))
 
 			End If
@@ -154,7 +154,7 @@ Namespace CreditorClaims
 			Dim PrintMembers = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PrintMemberInfo())(ProcedureMembers)
 			' IDs are collected group by group, so the result keeps the grouped order.
 			Dim groupedMembers = PrintMembers.GroupBy(Function(x) x.RoleName)
-			Dim managerProcedure = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(DirectCast(Me, IAmaController).AMAState.ManProcId).ManagerProcedure(0)
+			Dim managerProcedure = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(DirectCast(Me, MainController).AMAState.ManProcId).ManagerProcedure(0)
 			Dim manager = OBVEVO.Data.BO.ManagerBO.GetById(managerProcedure.manager_id).Manager(0)
 			Dim memberIdList As New List(Of Guid)
 			For Each groupedMember In groupedMembers
@@ -201,7 +201,7 @@ Namespace CreditorClaims
 							fio = If(String.IsNullOrEmpty(contactRow.shortname), contactRow.lastname, contactRow.shortname)
 						End If
 						Dim address As String = String.Empty
-						Dim deptorDS As DeptorDS.DeptorRow = DeptorBO.GetById(DirectCast(Me, IAmaController).AMAState.DebtorID).Deptor(0)
+						Dim deptorDS As DeptorDS.DeptorRow = DeptorBO.GetById(DirectCast(Me, MainController).AMAState.DebtorID).Deptor(0)
 
 						' For the debtor themselves the residential address comes first, for
 						' everyone else the postal address, each falling back to the other.
@@ -244,7 +244,7 @@ Namespace CreditorClaims
 						Dim haveVote As Boolean = False
 
 						If contactRow.ContactTypeName = "Физическое лицо" AndAlso DeptorBO.IsPhysical(deptorDS) Then
-							Dim DeptorFio = DeptorBO.GetDeptorName(DirectCast(Me, IAmaController).AMAState.DebtorID, Nothing, Nothing)
+							Dim DeptorFio = DeptorBO.GetDeptorName(DirectCast(Me, MainController).AMAState.DebtorID, Nothing, Nothing)
 							Dim DeptorINN = deptorDS.inn
 							' The debtor listed as a participant gets no vote; double spaces are
 							' collapsed before the name comparison.
@@ -273,10 +273,10 @@ Namespace CreditorClaims
 
 									' The parent procedure type decides the voting rule; with no
 									' parent, the procedure's own ID is compared instead.
-									Dim assemblyId As Guid = ManagerProcedureBO.DefineParentId(DirectCast(Me, IAmaController).AMAState.ProcedureID)
+									Dim assemblyId As Guid = ManagerProcedureBO.DefineParentId(DirectCast(Me, MainController).AMAState.ProcedureID)
 
 									If assemblyId.Equals(Guid.Empty) Then
-										assemblyId = DirectCast(Me, IAmaController).AMAState.ProcedureID
+										assemblyId = DirectCast(Me, MainController).AMAState.ProcedureID
 									End If
 
 									If assemblyId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
@@ -321,10 +321,10 @@ Namespace CreditorClaims
 								Else
 
 
-									Dim assemblyId As Guid = ManagerProcedureBO.DefineParentId(DirectCast(Me, IAmaController).AMAState.ProcedureID)
+									Dim assemblyId As Guid = ManagerProcedureBO.DefineParentId(DirectCast(Me, MainController).AMAState.ProcedureID)
 
 									If assemblyId.Equals(Guid.Empty) Then
-										assemblyId = DirectCast(Me, IAmaController).AMAState.ProcedureID
+										assemblyId = DirectCast(Me, MainController).AMAState.ProcedureID
 									End If
 
 									If assemblyId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
@@ -383,7 +383,7 @@ Namespace CreditorClaims
 		''' <param name="troller">путь для сохранения файла</param>
 		''' <returns>пусть до сохраненного файла</returns>
 		Public Function SaveNotificationFile(ueInfoText As String, cal_group_title As String, model As ModelForGenerateNotificationInPDF, participant As ModelMeetingParticipantForMeetingNotification, Optional ByVal troller As String = Nothing, Optional ByRef eEfrsbSetting As Boolean = True) As String
-			Dim deptorDS As DeptorDS.DeptorRow = DeptorBO.GetById(DirectCast(Me, IAmaController).AMAState.DebtorID).Deptor(0)
+			Dim deptorDS As DeptorDS.DeptorRow = DeptorBO.GetById(DirectCast(Me, MainController).AMAState.DebtorID).Deptor(0)
 
 			Dim path_to_html As String = String.Empty
 			Dim path_to_doc As String = String.Empty

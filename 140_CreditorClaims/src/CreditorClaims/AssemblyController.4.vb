@@ -297,7 +297,7 @@ Namespace CreditorClaims
 
         Private Sub SendStatistic(Sum As Interop.Datamart.DMStatisticSections)
 
-            Dim oAMACntr = TryCast(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+            Dim oAMACntr = TryCast(OBVEVO.UIBase.AMABaseController.Instance, MainController)
 
             If oAMACntr IsNot Nothing Then
                 oAMACntr.DoSendStatisticToDatamart(Sum, Nothing)

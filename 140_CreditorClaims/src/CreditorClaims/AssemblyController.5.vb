@@ -205,23 +205,23 @@ Partial Public Class AssemblyController
     End Function
 
     Public Sub SendReportStatistic()
-        ' If the base controller does not implement IAmaController, no statistic is sent and no
+        ' If the base controller does not implement MainController, no statistic is sent and no
         ' error is raised.
-        Dim baseController = TryCast(AMABaseController.Instance, IAmaController)
+        Dim baseController = TryCast(AMABaseController.Instance, MainController)
         If (baseController IsNot Nothing) Then
             baseController.DoSendStatisticToDatamart(DMStatisticSections.DMGetContactStatuses, Nothing)
         End If
     End Sub
 
     Public Sub SendSecondStatistic()
-        Dim baseController = TryCast(AMABaseController.Instance, IAmaController)
+        Dim baseController = TryCast(AMABaseController.Instance, MainController)
         If (baseController IsNot Nothing) Then
             baseController.DoSendStatisticToDatamart(DMStatisticSections.DMGetAddressesForMap, Nothing)
         End If
     End Sub
 
     Public Sub SendThirdStatistic()
-        Dim baseController = TryCast(AMABaseController.Instance, IAmaController)
+        Dim baseController = TryCast(AMABaseController.Instance, MainController)
         If (baseController IsNot Nothing) Then
             baseController.DoSendStatisticToDatamart(DMStatisticSections.DMReceiveMail, Nothing)
         End If
@@ -229,8 +229,8 @@ Partial Public Class AssemblyController
 
     Public Sub SendAssemblyStatistics(isNew As Boolean)
         ' Unlike the three senders above, this one does not check the cast. DirectCast throws
-        ' InvalidCastException if the instance does not implement IAmaController.
-        Dim baseController = DirectCast(AMABaseController.Instance, IAmaController)
+        ' InvalidCastException if the instance does not implement MainController.
+        Dim baseController = DirectCast(AMABaseController.Instance, MainController)
         If (isNew) Then
             baseController.DoSendStatisticToDatamart(DMStatisticSections.DMCreateNewAssembly, Nothing)
         Else
@@ -285,7 +285,7 @@ Partial Public Class AssemblyController
     Public Function CreateRepresentative2(json As String) As String
         ' The statistic is sent before the JSON is parsed, so it is recorded even when creation
         ' fails.
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.DMGetListRepresentative, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DMGetListRepresentative, Nothing)
         Dim CreditorRepControler As New CreditorRepresentativeController(DB.g_Connection)
         Dim creditorRepresentativeRegister As CreditorRepresentativeRegister = JsonConvert.DeserializeObject(Of CreditorRepresentativeRegister)(json)
         Dim new_record_id = DirectCast(CreditorRepControler, ICreditorRepresentativeController).CreateRepresentative(creditorRepresentativeRegister, AMAState.DebtorID, AMAState.ManProcId)

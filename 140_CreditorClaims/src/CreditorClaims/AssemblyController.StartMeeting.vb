@@ -187,7 +187,7 @@ Namespace CreditorClaims
                     ' Statistics are sent only on this branch: non-absentee meetings that are not
                     ' committee, worker or shareholder meetings. They are sent even when no stage
                     ' matched above.
-                    CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.PrintNoticeofMeeting, Nothing)
+                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.PrintNoticeofMeeting, Nothing)
                 End If
             End If
 

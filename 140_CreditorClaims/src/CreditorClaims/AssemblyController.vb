@@ -238,7 +238,7 @@ Partial Public Class AssemblyController
             If json <> assemblyAdapter.InitiatorsJson Then
                 If assembly.Initiators.Any(Function(el) el.IsEmployee) Then
 
-                    CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ClaimCreditors2, Nothing)
+                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ClaimCreditors2, Nothing)
 
                 End If
 
@@ -361,7 +361,7 @@ Partial Public Class AssemblyController
 
         ' The statistic is sent before parsing, so it is recorded even when the update fails or
         ' throws.
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.claim_reestr517, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.claim_reestr517, Nothing)
 
         Dim repController As New CreditorRepresentativeController(g_Connection)
 
@@ -386,7 +386,7 @@ Partial Public Class AssemblyController
 
             If assembly.Initiators.Any(Function(el) el.IsEmployee) Then
 
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ClaimCreditors2, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ClaimCreditors2, Nothing)
 
             End If
 
@@ -402,7 +402,7 @@ Partial Public Class AssemblyController
 
         If assembly.IsRepeatedMeeting Then
 
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Meeting_CommitteeCreditors4, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Meeting_CommitteeCreditors4, Nothing)
 
         End If
 

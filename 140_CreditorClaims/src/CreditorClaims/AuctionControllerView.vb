@@ -46,7 +46,7 @@ Public Class AuctionContentView
             Me._browser.Visible = True
             Me._browser.Navigate(PathHelper.BiddingHtmlPath)
             ' A statistic record is sent on every successful load of this view.
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.SMS_Uvedomleniya_vidacha, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SMS_Uvedomleniya_vidacha, Nothing)
             InitToolbar()
 
 
@@ -107,7 +107,7 @@ Public Class AuctionContentView
         ' back to the caller.
         Dim resultAsk = CreditorClaims.AuctionController.ShowOldSectionNotice()
         If (resultAsk) Then
-            CType(AMABaseController.Instance, IAmaController).DoCreateNewAuction()
+            CType(AMABaseController.Instance, MainController).DoCreateNewAuction()
         End If
         Return resultAsk
     End Function
@@ -155,7 +155,7 @@ Public Class AuctionContentView
     End Sub
 
     Public Sub OnCreateNewAuction() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Auction.IAuctionExternal.OnCreateNewAuction
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.SMS_Create_Auction, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SMS_Create_Auction, Nothing)
     End Sub
 
     Public Sub OpenUrl(url As String)

@@ -38,8 +38,8 @@ Public MustInherit Class BaseContentView
             Return m_controller
         End Get
         Set(ByVal value As IController)
-            ' A controller that is not an IAmaController throws an InvalidCastException here.
-            m_controller = DirectCast(value, IAmaController)
+            ' A controller that is not an MainController throws an InvalidCastException here.
+            m_controller = DirectCast(value, MainController)
         End Set
     End Property
 
@@ -60,7 +60,7 @@ Public MustInherit Class BaseContentView
         End Set
     End Property
 
-    Private m_controller As IAmaController = Nothing
+    Private m_controller As MainController = Nothing
     Private m_state As GridViewState = Nothing
 
     Protected Overridable ReadOnly Property CurrentState As GridViewState
@@ -77,7 +77,7 @@ Public MustInherit Class BaseContentView
 
     Protected ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(Me.Controller, IAmaController).AMAState
+            Return CType(Me.Controller, MainController).AMAState
         End Get
     End Property
 

@@ -150,7 +150,7 @@ Public Class BudgetController
                         IsCalc = True
 
                         CalcThread.RunWorkerAsync()
-                        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dsfmCalcBudget, Nothing)
+                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dsfmCalcBudget, Nothing)
                     ' This command only applies the summary totals. The full item recalculation
                     ' runs only through CalcRealExpense on the worker thread.
                     Case "ReCalcSumm"
@@ -169,7 +169,7 @@ Public Class BudgetController
     Private Sub EditBudgetItemVersions(ByVal viewDialog As Boolean, ByVal item_type As String)
         Dim non_custom As Boolean = False
         ' If the item type is not found, the procedure ID from AMAState is used instead.
-        Dim personal_card_id As Guid = (DirectCast(AMABaseController.Instance, IAmaController)).AMAState.ProcedureID
+        Dim personal_card_id As Guid = (DirectCast(AMABaseController.Instance, MainController)).AMAState.ProcedureID
         Dim ds As BudgetItemTypeDS = BudgetItemTypeBO.GetById(ParentControl.State.CurrentBudgetItem.itemtype_id)
         If ds.BudgetItemType.Count > 0 Then
             ' non_custom is taken from the item type only when viewDialog is False. When

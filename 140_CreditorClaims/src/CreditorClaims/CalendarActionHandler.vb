@@ -305,7 +305,7 @@ Public Class CalendarActionHandler
                         ShowDeals(cal_group_title.MainForm)
                     Case FormCustomDialog.CustomDialogResults.Result2
 
-                        Dim baseController As IAmaController = DirectCast(AMABaseController.Instance, IAmaController)
+                        Dim baseController As MainController = DirectCast(AMABaseController.Instance, MainController)
 
                         ' The statistic is sent before the document form opens, so it is recorded
                         ' even if that form is cancelled.
@@ -322,7 +322,7 @@ Public Class CalendarActionHandler
                 End Select
             End Using
         Else
-            Dim baseController As IAmaController = DirectCast(AMABaseController.Instance, IAmaController)
+            Dim baseController As MainController = DirectCast(AMABaseController.Instance, MainController)
             baseController.DoSendStatisticToDatamart(DMStatisticSection_GenerateCautiousness, Nothing)
             Using frmDoc = New ActionDocumentForm(cal_group_title.ManProcId, dificationId,
                         docId, cal_group_title.MainForm, True, WorkspaceState.CurrentUser.Id, Nothing, "")
@@ -344,7 +344,7 @@ Public Class CalendarActionHandler
     End Sub
 
     Private Shared Sub sendstatdocforanalyzedeal(Sum As Object, e As EventArgs)
-        Dim baseController As IAmaController = DirectCast(AMABaseController.Instance, IAmaController)
+        Dim baseController As MainController = DirectCast(AMABaseController.Instance, MainController)
         ' Nothing is sent when no procedure is selected, because the procedure name cannot be
         ' resolved from an empty id.
         If baseController.AMAState.ProcedureID <> Guid.Empty Then

@@ -67,7 +67,7 @@ Partial Public Class ClaimEditForm
             Next
         End If
 
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.DMAccountTraintionBtnOutcomeLinked, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DMAccountTraintionBtnOutcomeLinked, Nothing)
         Dim formOptions As AccountTransactionForm.FormOptions
         Dim acEditForm As AccountTransactionModel
 

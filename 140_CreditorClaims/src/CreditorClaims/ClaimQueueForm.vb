@@ -17,10 +17,10 @@ Partial Public Class ClaimQueueForm
     Private fCurClaimQueueCtrl As OBVEVO.UI.FormSelectCurClaimQueueUI
     Private eApplicationHandleCredClaims As Guid
     Private eEfrsbSetting As Boolean
-    Private eAMABaseController As IAmaController = OBVEVO.UIBase.AMABaseController.Instance
+    Private eAMABaseController As MainController = OBVEVO.UIBase.AMABaseController.Instance
     Public ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState
+            Return CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 

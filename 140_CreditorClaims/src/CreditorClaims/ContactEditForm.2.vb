@@ -13,9 +13,9 @@ Partial Public Class ContactEditForm
 
     Protected ReadOnly Property AMAState As WorkspaceState
         Get
-            ' The controller singleton must implement IAmaController; otherwise CType throws
+            ' The controller singleton must implement MainController; otherwise CType throws
             ' InvalidCastException.
-            Return CType(CObj(AMABaseController.Instance), IAmaController).AMAState
+            Return CType(CObj(AMABaseController.Instance), MainController).AMAState
         End Get
     End Property
 

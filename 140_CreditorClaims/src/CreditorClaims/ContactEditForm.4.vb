@@ -418,7 +418,7 @@ Partial Public Class ContactEditForm
 
         Dim row As ContactDS.ContactRow = BO.ContactBO.GetById(currentContactId, Nothing).Contact(0)
         Close()
-        Dim main As IAmaController = TryCast(AMABaseController.Instance, IAmaController)
+        Dim main As MainController = TryCast(AMABaseController.Instance, MainController)
         If main IsNot Nothing Then
             Dim inn As String = row.inn
             Dim ogrn As String = row.ogrn
@@ -565,7 +565,7 @@ Partial Public Class ContactEditForm
             End If
         End If
 
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Statistic_EGRULClick, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Statistic_EGRULClick, Nothing)
     End Sub
 
     ''' <summary>

@@ -283,11 +283,11 @@ Partial Public Class CreditorClaimForm
         End If
 
         ' The statistic is sent whether or not the edit window returned a result.
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.OpenAccountTransactionFromCreditorAcc, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenAccountTransactionFromCreditorAcc, Nothing)
     End Sub
 
     Private Sub SendDatamartStatistic(section As DMStatisticSections)
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(section, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(section, Nothing)
     End Sub
 
 #Region "DataGridView control Events and Methods"

@@ -67,8 +67,8 @@ Partial Public Class CreditorClaimForm : Inherits System.Windows.Forms.Form : Im
         PendingContact = Nothing
         _creditor = Nothing
         ' CType throws InvalidCastException if AMABaseController.Instance does not implement
-        ' IAmaController, so the form cannot be built without a compatible controller.
-        MainController = CType(AMABaseController.Instance, IAmaController)
+        ' MainController, so the form cannot be built without a compatible controller.
+        MainController = CType(AMABaseController.Instance, MainController)
         _actionText = String.Empty
         _logMessage = String.Empty
         CaseBookId = Guid.Empty

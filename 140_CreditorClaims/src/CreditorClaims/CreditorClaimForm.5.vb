@@ -474,7 +474,7 @@ Namespace CreditorClaims
                 ' After AcceptChanges the rows are no longer marked as added.
                 _creditorRegistryData.AcceptChanges()
 
-                Dim appController = CType(AMABaseController.Instance, IAmaController)
+                Dim appController = CType(AMABaseController.Instance, MainController)
                 appController.DoSendStatisticToDatamart(DMStatisticSections.CreditorClaims, Nothing)
                 ' FormMode 50 is also counted as a pawn certificate.
                 If FormMode = 50 Then

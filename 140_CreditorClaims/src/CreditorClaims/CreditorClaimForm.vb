@@ -229,7 +229,7 @@ Partial Public Class CreditorClaimForm
     Private CreditorName As String
     Private PendingContact As OBVEVO.Analytics.Serialization.ContactFull
     Private _creditor As Кредитор
-    Private MainController As IAmaController
+    Private MainController As MainController
     Private _actionText As String
     Private _logMessage As String
     Private CaseBookId As Guid

@@ -269,7 +269,7 @@ Public Class ProcedureCreditorsGrid : Inherits ContactFilterBase
             Data.BO.ContactBO.Create(ds, Nothing)
             ' The creation log takes the procedure id from the shared controller state, while the
             ' deletion log below uses this grid's ManProcId.
-            ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+            ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
             ' eEfrsb ends up equal to eEfrsbSetting: true if the caller asked for the dialog or
             ' the name came out empty.
             If eEfrsbSetting Then eEfrsb = eEfrsbSetting
@@ -377,7 +377,7 @@ Public Class RepresentativeCreditorsGrid : Inherits ContactFilterBase
             End If
             ds.Contact.AddContactRow(row)
             Data.BO.ContactBO.Create(ds, Nothing)
-            ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+            ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
             ' eEfrsb ends up equal to eEfrsbSetting after the name checks above.
             If eEfrsbSetting Then eEfrsb = eEfrsbSetting
             If troller AndAlso eEfrsb Then

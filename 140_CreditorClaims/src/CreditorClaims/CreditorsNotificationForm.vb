@@ -112,7 +112,7 @@ Partial Public Class CreditorsNotificationForm
 
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -509,7 +509,7 @@ Partial Public Class CreditorsNotificationForm
                 Progress.CloseP()
                 Me.Cursor = Cursors.Default
                 Me.Enabled = True
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationPrint, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationPrint, Nothing)
             End Sub
 
         If Not _backgroundWorker.IsBusy Then
@@ -603,7 +603,7 @@ Partial Public Class CreditorsNotificationForm
                 Progress.CloseP()
                 Me.Cursor = Cursors.Default
                 Me.Enabled = True
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationWord, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationWord, Nothing)
             End Sub
 
         If Not _backgroundWorker.IsBusy Then
@@ -779,7 +779,7 @@ Partial Public Class CreditorsNotificationForm
                 Progress.CloseP()
                 Me.Cursor = Cursors.Default
                 Me.Enabled = True
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationOnePdf, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationOnePdf, Nothing)
             End Sub
 
         If Not _backgroundWorker.IsBusy Then
@@ -901,7 +901,7 @@ Partial Public Class CreditorsNotificationForm
                 Progress.CloseP()
                 Me.Cursor = Cursors.Default
                 Me.Enabled = True
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationManyPdf, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationManyPdf, Nothing)
             End Sub
 
         If Not _backgroundWorker.IsBusy Then
@@ -986,7 +986,7 @@ Partial Public Class CreditorsNotificationForm
     End Function
 
     Public Sub OnAttachSign() Implements IExternalPacketCreditorsNotification.OnAttachSign
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrScanEgrul, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrScanEgrul, Nothing)
     End Sub
 
 

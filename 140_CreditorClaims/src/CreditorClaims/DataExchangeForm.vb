@@ -54,8 +54,8 @@ Public Class DataExchangeForm
 #Region "Properties"
 	Private ReadOnly Property AMAState As WorkspaceState
 		Get
-			' CType throws if the controller does not implement IAmaController.
-			Return CType(AMABaseController.Instance, IAmaController).AMAState
+			' CType throws if the controller does not implement MainController.
+			Return CType(AMABaseController.Instance, MainController).AMAState
 		End Get
 	End Property
 #End Region
@@ -858,10 +858,10 @@ Public Class DataExchangeForm
 	End Sub
 
 	''' <summary>
-	''' Nothing is sent when the controller does not implement IAmaController.
+	''' Nothing is sent when the controller does not implement MainController.
 	''' </summary>
 	Private Sub SendStatisticToDatamart(ByVal dificationId As Interop.Datamart.DMStatisticSections)
-		Dim controller = TryCast(AMABaseController.Instance, IAmaController)
+		Dim controller = TryCast(AMABaseController.Instance, MainController)
 		If controller IsNot Nothing Then
 			controller.DoSendStatisticToDatamart(dificationId, Nothing)
 		End If

@@ -156,8 +156,8 @@ Namespace CreditorClaims
         Public ReadOnly Property AMAState As WorkspaceState
             Get
                 ' Reads the controller's state on every access, so the current procedure is always
-                ' used. This throws if the instance is not an IAmaController.
-                Return DirectCast(AMABaseController.Instance, IAmaController).AMAState
+                ' used. This throws if the instance is not an MainController.
+                Return DirectCast(AMABaseController.Instance, MainController).AMAState
             End Get
         End Property
 
@@ -412,7 +412,7 @@ Namespace CreditorClaims
                 Dim reports As New ActionDocumentForm(Me.AMAState.ManProcId, fictuousDocumentgroupValue.action_id, fictuousDocumentgroupValue.document_id, m_Troller, True, Nothing, Nothing, "")
                 ' Statistics are sent before the dialog opens, whether or not a document is
                 ' produced.
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.Development, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Development, Nothing)
 
                 ' The form is disposed once the modal dialog closes.
                 Using (reports)
@@ -437,7 +437,7 @@ Namespace CreditorClaims
 
         Private Sub SendActivityToGoogleAnalitics(sender As Object, e As EventArgs)
 
-            Dim controller As IAmaController = DirectCast(AMABaseController.Instance, IAmaController)
+            Dim controller As MainController = DirectCast(AMABaseController.Instance, MainController)
 
             ' Nothing is sent when no procedure is selected. The label comes from m_messageText
             ' set by ShowFictitiousBankruptcyDoc.
@@ -490,7 +490,7 @@ Namespace CreditorClaims
         End Function
 
         Public Sub OnCreateNewDeal() Implements IDealsExternal.OnCreateNewDeal
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateDeal, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDeal, Nothing)
             GoogleAnalytics.Instance.SendAction("Анализ сделок", "Сделки", "Добавление сделки")
         End Sub
 
@@ -685,8 +685,8 @@ Namespace CreditorClaims
         ''' </summary>
         ''' <param name="section">Раздел Datamart на основе которого строится статистика</param>
         Private Sub SendStatistic(section As DMStatisticSections)
-            Dim amaController = TryCast(AMABaseController.Instance, IAmaController)
-            ' Does nothing when the controller does not implement IAmaController.
+            Dim amaController = TryCast(AMABaseController.Instance, MainController)
+            ' Does nothing when the controller does not implement MainController.
             amaController?.DoSendStatisticToDatamart(section, Nothing)
         End Sub
     End Class

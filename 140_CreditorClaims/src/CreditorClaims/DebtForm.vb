@@ -65,7 +65,7 @@ Public Class DebtForm
 
     Protected ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return DirectCast(AMABaseController.Instance, IAmaController).AMAState
+            Return DirectCast(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 

@@ -22,7 +22,7 @@ Namespace CreditorClaims
         End Function
 
         Public Sub SendDatamartStatistics(statistic As Interop.Datamart.DMStatisticSections) Implements GARTARO.Data.CS.Debtor.Model.IDebtorAccountBridge.SendDatamartStatistics
-            CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(statistic, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(statistic, Nothing)
         End Sub
 
         ''' <summary>
@@ -32,7 +32,7 @@ Namespace CreditorClaims
         Public Sub SendGoogleAnalitics(label As String) Implements GARTARO.Data.CS.Debtor.Model.IDebtorAccountBridge.SendGoogleAnalitics
             If Not String.IsNullOrEmpty(label) Then
 
-                Dim manProcType = OBVEVO.Data.DBCommon.GetProcedureType(CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState.ProcedureID, Nothing)
+                Dim manProcType = OBVEVO.Data.DBCommon.GetProcedureType(CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ProcedureID, Nothing)
                 Dim nameProcType As String = OBVEVO.Data.DBCommon.GetShortCurrentProcedureName(manProcType)
 
                 OBVEVO.Analytics.GoogleAnalytics.Instance().SendAction("Счета", label, nameProcType)

@@ -16,7 +16,7 @@ Namespace CreditorClaims
 
         Protected ReadOnly Property AMAState As WorkspaceState
             Get
-                Return CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState
+                Return CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
             End Get
         End Property
 
@@ -228,7 +228,7 @@ Namespace CreditorClaims
         ''' </summary>
         Public Function AddIncome(owner As System.Windows.Forms.IWin32Window, Optional title As String = "") As OBVEVO.Data.AccountDS.AccountTransactionRow Implements IDebtorDebtBridge.AddIncome
 
-            CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.IncomeDebitor, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.IncomeDebitor, Nothing)
 
             Dim dsAccount As New OBVEVO.Data.AccountDS
             Using frm As New AccountTransactionForm(AMAState.ManProcId, Guid.Empty,
@@ -296,7 +296,7 @@ Namespace CreditorClaims
         ''' All statistics from this adapter go through the host controller with no extra data.
         ''' </summary>
         Private Sub SendStatisticsToDatamart(sectionCode As Interop.Datamart.DMStatisticSections)
-            CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(sectionCode, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(sectionCode, Nothing)
         End Sub
 
         ''' <summary>

@@ -34,7 +34,7 @@ Partial Public Class DebtorForm
 
     Protected ReadOnly Property AMAState As WorkspaceState
         Get
-            Return DirectCast(AMABaseController.Instance, IAmaController).AMAState
+            Return DirectCast(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -426,11 +426,11 @@ Partial Public Class DebtorForm
 #End Region
 
     Private Sub SendStatistic203()
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(203, DMStatisticSections), Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(203, DMStatisticSections), Nothing)
     End Sub
 
     Private Sub SendStatistic310()
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(310, DMStatisticSections), Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(310, DMStatisticSections), Nothing)
     End Sub
 
     Private Sub ApplyAddressLabels()

@@ -171,7 +171,7 @@ Namespace CreditorClaims
 
         Private Sub OnPrintDebtorClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPrint.Click
             ReportBO.PrintDeptor(_debtorId)
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.PrintDebtor, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.PrintDebtor, Nothing)
         End Sub
 
         Private Function IsAccountStatusMismatch(ByVal bankAccount As DebtorBankAccount, accountRow As OBVEVO.Data.DeptorAccountDS.DeptorAccountRow) As Boolean
@@ -424,7 +424,7 @@ Namespace CreditorClaims
                 Me.SaveDebtor(Me, Nothing)
             End If
 
-            Dim controller As IAmaController = DirectCast(AMABaseController.Instance, IAmaController)
+            Dim controller As MainController = DirectCast(AMABaseController.Instance, MainController)
             If OBVEVO.Common.Settings.Instance.UseOldPacketRequest Then
                 controller.DoSendStatisticToDatamart(DMStatisticSections.PacketOfSpousesAndWards, Nothing)
                 Dim spouseForm As New PacketRequestForm(_debtorId2, _caseId, _debtorId, _managerProcedureId, PartyKind.Spouse, Nothing)
@@ -653,19 +653,19 @@ Namespace CreditorClaims
         End Function
 
         Private Sub OnAddedIncome()
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(60, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(60, DMStatisticSections), Nothing)
         End Sub
 
         Private Sub OnImportIncome()
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(59, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(59, DMStatisticSections), Nothing)
         End Sub
 
         Public Sub OnSaveSpouse() Implements IExternalDebtor.OnSaveSpouse
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(61, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(61, DMStatisticSections), Nothing)
         End Sub
 
         Public Sub OnAddPreviousSpouseFIO() Implements IExternalDebtor.OnAddPreviousSpouseFIO
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(205, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(205, DMStatisticSections), Nothing)
         End Sub
     End Class
 

@@ -821,7 +821,7 @@ Partial Public Class DebtorForm
     ''' Records the save under the ward-save statistics section.
     ''' </summary>
     Public Sub OnSaveHeir() Implements IExternalDebtor.OnSaveHeir
-        DirectCast(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.stsDebtor_WardSave, Nothing)
+        DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.stsDebtor_WardSave, Nothing)
     End Sub
 
     ''' <summary>

@@ -23,7 +23,7 @@ Public Class DebtorLookupController
 
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return CType(Instance, IAmaController).AMAState
+            Return CType(Instance, MainController).AMAState
         End Get
     End Property
 

@@ -83,7 +83,7 @@ Public Class DebtorSelectorForm
 #Region " Установка свойств контролов "
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return (CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)).AMAState
+            Return (CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)).AMAState
         End Get
     End Property
 

@@ -477,7 +477,7 @@ Namespace CreditorClaims
 
             UiCommandHelper.ExportHtmlReportToPath(Global.GARTARO.Data.CS.DebitorDebt.Reports.DebtorDebtSummaryTableHtml.DocumentStyles, Global.GARTARO.Data.CS.DebitorDebt.Reports.DebtorDebtSummaryTableHtml.PrepareTable(dsDeptor, dsDeptorsDebt), GetSummaryTableFilename(dsDeptor))
             OBVEVO.Analytics.GoogleAnalytics.Instance.SendAction("Конкурсная масса", "Сводный анализ дебиторской задолженности", "Сводный анализ дебиторской задолженности")
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(106, Interop.Datamart.DMStatisticSections), Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(106, Interop.Datamart.DMStatisticSections), Nothing)
         End Sub
 
         ''' <summary>
@@ -492,7 +492,7 @@ Namespace CreditorClaims
                 f.ShowDialog(AMAState.MainForm)
                 Return
             End If
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(133, Interop.Datamart.DMStatisticSections), Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(133, Interop.Datamart.DMStatisticSections), Nothing)
             Dim controller As DatamartExposureService = New DatamartExposureService()
             controller.SendItemsToDatamart(Me.AMAState)
         End Sub

@@ -131,7 +131,7 @@ Public Partial Class FinReportDocGenForm
 
             CallDocumentGeneration()
 
-            Dim _amabasecontroller As IAmaController = DirectCast(AMABaseController.Instance, IAmaController)
+            Dim _amabasecontroller As MainController = DirectCast(AMABaseController.Instance, MainController)
 
             _amabasecontroller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dsReportGeneration, Nothing)
             ' CallDocumentGeneration catches its own errors, so both statistics are sent even when

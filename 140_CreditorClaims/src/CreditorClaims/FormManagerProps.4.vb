@@ -252,7 +252,7 @@ Namespace CreditorClaims
 				' id.
 				If If(HeaderData?.Header.FirstOrDefault()?.document_id, Guid.Empty) <> prevSelectedHeaderId Then
 					If CType(Me.cmbHeaders.SelectedValue, Guid) = prevSelectedHeaderId Then
-						CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Header_DefaultHeaderSelected, Nothing)
+						CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Header_DefaultHeaderSelected, Nothing)
 					End If
 				End If
 

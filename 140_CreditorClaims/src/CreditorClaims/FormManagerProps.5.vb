@@ -202,11 +202,11 @@ Partial Public Class FormManagerProps
     Private Sub OpenInstructionAndSendStatistics(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles linkSignAddHelp.LinkClicked
         Dim linkInstructionHelp As String = Interop.Instruction.InstructionUrlHelper.GetUrl(Interop.Instruction.InstructionUrlIds.ManagerMagick)
         OpenUrl(linkInstructionHelp)
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmOpenedInstruction_BlockMagick, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmOpenedInstruction_BlockMagick, Nothing)
     End Sub
 
     Private Sub SendDocumentsStatistic()
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmManagerDocuments, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmManagerDocuments, Nothing)
     End Sub
 
     Private Sub OpenUrl(linkInstructionHelp As String)
@@ -225,7 +225,7 @@ Partial Public Class FormManagerProps
             ClearSignature()
         Else
             BrowseSignatureFile()
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmimg_sign, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmimg_sign, Nothing)
         End If
     End Sub
 
@@ -406,7 +406,7 @@ Partial Public Class FormManagerProps
             ' The statistic, the caption update and the database update all happen only when the
             ' dialog returns OK.
             If form.ShowDialog(Me) = DialogResult.OK Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmBankInfo_LinkOpen, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmBankInfo_LinkOpen, Nothing)
                 Dim newJson = mainExternal.GetModel()
                 row.bank_account_properties_json = newJson
                 lnkOpenManagerAccount.Text =

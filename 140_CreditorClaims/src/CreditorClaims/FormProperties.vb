@@ -401,7 +401,7 @@ Partial Public Class FormProperties
     End Sub
 
     Private Sub SendStatisticToDatamart(ByVal code As Interop.Datamart.DMStatisticSections)
-        CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(code, Nothing)
+        CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(code, Nothing)
     End Sub
 
     Private Sub btnChooseFont_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnChooseFont.Click
@@ -495,7 +495,7 @@ Partial Public Class FormProperties
     ''' </summary>
     Private Sub cbShowProcedureContinueHistory_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Me.cbShowProcedureContinueHistory.Checked Then
-            CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.TurnOnOptionShowProcedureContinueHistory, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.TurnOnOptionShowProcedureContinueHistory, Nothing)
         End If
     End Sub
 

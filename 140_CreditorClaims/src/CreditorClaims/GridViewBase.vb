@@ -4,7 +4,7 @@ Namespace CreditorClaims
 ''' dispatches content commands. Subclasses supply ToolbarActions and PopupActions, and override the
 ''' print and comment hooks.
 ''' </summary>
-Public MustInherit Class GridViewBase : Inherits IAmaController
+Public MustInherit Class GridViewBase : Inherits MainController
 
     Sub New(ByVal view As OBVEVO.UIBase.IView)
         MyBase.New(view)

@@ -31,8 +31,8 @@ Namespace CreditorClaims
         'Протектед оставил тут на будущее, при случае поменять на public если надо
         Protected ReadOnly Property AMAState As WorkspaceState
             Get
-                ' Throws if the view's controller does not implement IAmaController.
-                Return DirectCast(Me.View.Controller, IAmaController).AMAState
+                ' Throws if the view's controller does not implement MainController.
+                Return DirectCast(Me.View.Controller, MainController).AMAState
             End Get
         End Property
 

@@ -357,8 +357,8 @@ Namespace CreditorClaims
         ''' <remarks></remarks>
         Public Sub SendStatisticToDatamart(ByVal section As Integer) Implements IKommersantMessagesBridge.SendStatisticToDatamart
             ' DirectCast throws InvalidCastException if the controller instance does not implement
-            ' IAmaController.
-            Dim controller = DirectCast(AMABaseController.Instance, IAmaController)
+            ' MainController.
+            Dim controller = DirectCast(AMABaseController.Instance, MainController)
             ' The integer is passed on without a range check.
             Dim statisticSection = CType(section, DMStatisticSections)
             controller.DoSendStatisticToDatamart(statisticSection, Nothing)

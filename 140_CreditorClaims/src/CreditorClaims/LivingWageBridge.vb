@@ -19,7 +19,7 @@ Namespace CreditorClaims
 #Region " Свойства "
         Protected ReadOnly Property AMAState() As WorkspaceState
             Get
-                Return CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState
+                Return CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
             End Get
         End Property
 

@@ -62,11 +62,11 @@ Public Class LookupsForm
     End Sub
 
     ''' <summary>
-    ''' The shared controller instance must implement IAmaController, otherwise the cast throws.
+    ''' The shared controller instance must implement MainController, otherwise the cast throws.
     ''' </summary>
     Protected ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState
+            Return CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 

@@ -444,7 +444,7 @@ Public Class MailInController
                 If xlsFormExportExcel.exportExcelModel.ExportType = "0" Then
                     MyBase.DoCommand("GridReport")
                 Else
-                    DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(173, Nothing)
+                    DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(173, Nothing)
                     Dim AMO As New MailExcelTable(WorkspaceState.CurrentManagerId, xlsFormExportExcel.exportExcelModel)
                     Dim xlsController As New ExportExcelController(AMAState.MainForm, AMO)
                     Dim fp As New FormProgress("Генерация документа", New OBVEVO.Common.CS.Sys.ThreadProc(AddressOf xlsController.DoCreateDocument))

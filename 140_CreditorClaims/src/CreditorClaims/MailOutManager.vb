@@ -28,7 +28,7 @@ Public Class MailOutManager
 
     Private ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -117,10 +117,10 @@ Public Class MailOutManager
             config.DoConvertMailNumberToLong(MailNumbers, mask)
 
 
-            ProcID = CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId
+            ProcID = CType(AMABaseController.Instance, MainController).AMAState.ManProcId
             ' Switch only if the workspace shows another procedure, so the refresh below lists the
             ' rows just saved.
-            If _manProcId <> ProcID Then CType(AMABaseController.Instance, IAmaController).SwitchToProcedure(procRow.manager_id, procRow.deptor_id, procRow.procedure_id)
+            If _manProcId <> ProcID Then CType(AMABaseController.Instance, MainController).SwitchToProcedure(procRow.manager_id, procRow.deptor_id, procRow.procedure_id)
             ' The sections must be opened and Refresh run before selection, since selection walks
             ' the rows currently in the grid.
             AMABaseController.Instance.DoCommand("MailSection")

@@ -91,9 +91,9 @@ Public Class ManagerDocScanBridge : Implements GARTARO.FileStore.Core.Interfaces
   ''' Despite its name, the parameter is a statistics section, not a scan ID.
   ''' </summary>
   Private Sub AddStatistic(dificationId As Interop.Datamart.DMStatisticSections)
-    Dim controller = TryCast(AMABaseController.Instance, IAmaController)
+    Dim controller = TryCast(AMABaseController.Instance, MainController)
 
-    ' When the current controller does not implement IAmaController, the statistic is skipped
+    ' When the current controller does not implement MainController, the statistic is skipped
     ' without any log entry.
     If controller IsNot Nothing Then
       controller.DoSendStatisticToDatamart(dificationId, Nothing)

@@ -301,7 +301,7 @@ Namespace CreditorClaims
                 SaveClick(Me, Nothing)
             End If
 
-            Dim nController = CType(AMABaseController.Instance, IAmaController)
+            Dim nController = CType(AMABaseController.Instance, MainController)
             ' Statistics are sent on every pass that reaches here, whether or not the packet form
             ' is later shown.
             nController.DoSendStatisticToDatamart(DMStatisticSections.ManagerProcedurePacketRequest, Nothing)

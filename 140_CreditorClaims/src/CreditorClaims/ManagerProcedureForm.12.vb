@@ -141,7 +141,7 @@ Partial Class ManagerProcedureForm
                     ' The stored publication is read before the dialog. It is the result when the
                     ' dialog returns Nothing.
                     Dim publication = MassMediaController.GetModel(Owner._manProcId)
-                    Dim baseController = CType(AMABaseController.Instance, IAmaController)
+                    Dim baseController = CType(AMABaseController.Instance, MainController)
                     Dim userId As Guid = WorkspaceState.CurrentUser.Id
                     Dim editedPublication = RegisterKommersantController.OpenMassMediaForm(Owner.ManProcId, userId, Nothing, Owner, True)
                     If editedPublication Is Nothing Then

@@ -517,7 +517,7 @@ Namespace CreditorClaims
         Private Shared Sub SendUserProcedureStatistic(procedureTypeId As Guid)
             ' The statistic is sent only for user procedure types, with no payload.
             If DBCommon.IsUserProcedureType(procedureTypeId) Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.UserProcedureCreated, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.UserProcedureCreated, Nothing)
             End If
         End Sub
     End Class

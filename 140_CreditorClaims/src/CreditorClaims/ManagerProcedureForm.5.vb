@@ -59,7 +59,7 @@ Partial Public Class ManagerProcedureForm
 
 
             'Отрпавка статистики в дм
-            Dim stats As IAmaController = DirectCast(AMABaseController.Instance, IAmaController)
+            Dim stats As MainController = DirectCast(AMABaseController.Instance, MainController)
             If (Not SkipIoStatistics AndAlso _generalTab.Manager.IsIOManager) Then
                 stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_KoordConstr, Nothing)
             End If

@@ -454,7 +454,7 @@ Namespace CreditorClaims
                 Me.SaveClick(Me, Nothing)
             End If
 
-            Dim du As IAmaController = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+            Dim du As MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
             ' Physical-person procedures use the union packet request unless the old mode is
             ' turned on in settings.
             If DBCommon.ProcedureForPhysical(_procedureId) AndAlso Not Settings.Instance.UseOldPacketRequest Then

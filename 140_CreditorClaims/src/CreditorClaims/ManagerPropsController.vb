@@ -19,7 +19,7 @@ Public Class ManagerPropsController
 
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return DirectCast(Instance, IAmaController).AMAState
+            Return DirectCast(Instance, MainController).AMAState
         End Get
     End Property
 

@@ -412,7 +412,7 @@ Partial Public Class ManagerReportPreviewForm
     End Function
 
     Public Sub SendStatistic(statisticName As String) Implements IManagerReportPreviewExternal.SendStatistic
-        Dim controller As IAmaController = CType(AMABaseController.Instance, IAmaController)
+        Dim controller As MainController = CType(AMABaseController.Instance, MainController)
 
         ' Only this exact name sends a statistic; any other name is ignored.
         If statisticName = "исключенияизкм" Then
@@ -425,7 +425,7 @@ Partial Public Class ManagerReportPreviewForm
         ' Enum.TryParse accepts numeric text even for values the enum does not define, so any
         ' non-negative number passes.
         If sectionId >= 0 AndAlso [Enum].TryParse(CStr(sectionId), section) Then
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(section, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(section, Nothing)
         End If
     End Sub
 
@@ -654,7 +654,7 @@ Partial Public Class ManagerReportPreviewForm
                     Case "PrintReportInPDF"
                         ExportPdfReport(args)
                         args.Data = String.Empty
-                        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(215, DMStatisticSections), Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(215, DMStatisticSections), Nothing)
                 End Select
 
                 ' e.Result carries the arguments back. The completion handler reads the callback
@@ -935,7 +935,7 @@ Partial Public Class ManagerReportPreviewForm
                             Dim faModel As РезультатыФинанализа
                             Using faForm As New FormResultsOfFA(Результаты.По_названию(procedureRow.p_name), procedureRow.d_name)
                                 faForm.LoadFrom(faResults)
-                                If DialogResult.OK = faForm.ShowDialog(CType(AMABaseController.Instance, IAmaController).AMAState.MainForm) Then
+                                If DialogResult.OK = faForm.ShowDialog(CType(AMABaseController.Instance, MainController).AMAState.MainForm) Then
                                     DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, CType(245, DMStatisticSections), Nothing)
                                     ' The form's values are written into faResults first. The same
                                     ' object is then serialized and stored, so both match.
@@ -1002,7 +1002,7 @@ Partial Public Class ManagerReportPreviewForm
     End Sub
 
     Private Shared Function BackgroundChangeReportPreview(managerProcedure As ManagerProcedureDS.ManagerProcedureRow) As String
-        Dim controller As IAmaController = CType(AMABaseController.Instance, IAmaController)
+        Dim controller As MainController = CType(AMABaseController.Instance, MainController)
         controller.DoSendStatisticToDatamart(CType(361, DMStatisticSections), Nothing)
 
         ' The period start falls back in order: stored start, then proc_start_resolute, then
@@ -1057,7 +1057,7 @@ Partial Public Class ManagerReportPreviewForm
             Dim generator As New ManagerDocumentGenerator()
             ' The generation date passed here is the current time, not ReportDate.
             generator.GenerateDocument(_manProcId, Now, scanfilename, _withSign, args.Data, False, "")
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(33, DMStatisticSections), Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(33, DMStatisticSections), Nothing)
             GoogleAnalytics.Instance().SendAction("Превью отчета (главная форма).", "Открыть в MS Word превью отчет", "Открыть в MS Word превью отчет")
         Catch ex As Exception
             Alert.ShowErrorBox(ex)
@@ -1081,7 +1081,7 @@ Partial Public Class ManagerReportPreviewForm
             wordDoc = Path.Combine(reportFolderPath, Path.GetFileName(wordDoc))
             ShowProgressText("Открываем файл с отчетом")
 
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(206, DMStatisticSections), Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(206, DMStatisticSections), Nothing)
         Catch ex As Exception
             wordDoc = String.Empty
             ShowErrorWindow(Me, ex.Message, ex)
@@ -1271,7 +1271,7 @@ Partial Public Class ManagerReportPreviewForm
                 Directory.Delete(vz_imageFolder, True)
             End If
 
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(206, DMStatisticSections), Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(206, DMStatisticSections), Nothing)
         Catch ex As Exception
             ShowErrorWindow(Me, ex.Message, ex)
         End Try
@@ -1733,7 +1733,7 @@ Partial Public Class ManagerReportPreviewForm
     End Function
 
     Public Sub OnClickSelectDocumentRecipient() Implements IManagerReportPreviewExternal.OnClickSelectDocumentRecipient
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(32, DMStatisticSections), Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(32, DMStatisticSections), Nothing)
     End Sub
 #End Region
 

@@ -229,7 +229,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' Отправка статистики в Datamart
     ''' </summary>
     Public Sub SendStatistic(groupTitle As String) Implements IManagerReportPreviewExternal.SendStatistic
-        Dim AU_Controller = DirectCast(AMABaseController.Instance, IAmaController)
+        Dim AU_Controller = DirectCast(AMABaseController.Instance, MainController)
         ' Only this exact group title sends a statistic; any other title does nothing.
         If groupTitle = "исключенияизкм" Then
             AU_Controller.DoSendStatisticToDatamart(CType(286, DMStatisticSections), Nothing)
@@ -244,7 +244,7 @@ Partial Public Class ManagerReportPreviewForm2
         ' Negative ids are ignored. Enum.TryParse also accepts numeric strings that are not
         ' defined members of DMStatisticSections, so such ids are still sent.
         If sID >= 0 AndAlso [Enum].TryParse(CStr(sID), statId) Then
-            Dim AU_Controller = DirectCast(AMABaseController.Instance, IAmaController)
+            Dim AU_Controller = DirectCast(AMABaseController.Instance, MainController)
             AU_Controller.DoSendStatisticToDatamart(statId, Nothing)
         End If
     End Sub
@@ -444,7 +444,7 @@ Partial Public Class ManagerReportPreviewForm2
                         formArgs.Data = String.Empty
                         ' This statistic is sent after ExportReportToPdf returns, even when the
                         ' export showed an error, because that method handles its own exceptions.
-                        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.Нажимаем_сохранить_в_PDF_на_превью, Nothing)
+                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Нажимаем_сохранить_в_PDF_на_превью, Nothing)
                 End Select
 
                 e.Result = formArgs
@@ -720,7 +720,7 @@ Partial Public Class ManagerReportPreviewForm2
                                 resultsForm.LoadFrom(faResults)
                                 ' This form is owned by the main application window, not by this
                                 ' preview dialog.
-                                If DialogResult.OK = resultsForm.ShowDialog(DirectCast(AMABaseController.Instance, IAmaController).AMAState.MainForm) Then
+                                If DialogResult.OK = resultsForm.ShowDialog(DirectCast(AMABaseController.Instance, MainController).AMAState.MainForm) Then
                                     DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, DMStatisticSections.Оповещаем_statsender_что_отправили_результаты_финанализа_в_процедилку, Nothing)
                                     ' Results are saved from the form into faResults first, then
                                     ' copied into the report model, and only after that stored for
@@ -797,7 +797,7 @@ Partial Public Class ManagerReportPreviewForm2
         Try
             Dim generator As New ManagerDocumentGenerator()
             generator.GenerateDocument(_manprocId, Now, _savePath, _withSign, formArgs.Data, False, "")
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(33, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(33, DMStatisticSections), Nothing)
             GoogleAnalytics.Instance().SendAction("Превью отчета (главная форма).", "Открыть в MS Word превью отчет", "Открыть в MS Word превью отчет")
         Catch e As Exception
             Alert.ShowErrorBox(e)
@@ -823,7 +823,7 @@ Partial Public Class ManagerReportPreviewForm2
             ' opened and logged.
             reportFile = Path.Combine(fsPath, Path.GetFileName(reportFile))
             ShowProgressMessage("Открываем файл с отчетом")
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.AU_Report_DOC_Click, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.AU_Report_DOC_Click, Nothing)
         Catch ex As Exception
             reportFile = String.Empty
 
@@ -969,7 +969,7 @@ Partial Public Class ManagerReportPreviewForm2
                 ShowProgressMessage("Удаляем папку с изображениями...")
                 Directory.Delete(imagesFolder, True)
             End If
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.AU_Report_DOC_Click, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.AU_Report_DOC_Click, Nothing)
         Catch ex As Exception
             ShowProgressError(Me, ex.Message, ex)
         End Try
@@ -1488,7 +1488,7 @@ Partial Public Class ManagerReportPreviewForm2
     End Function
 
     Public Sub OnClickSelectDocumentRecipient() Implements IManagerReportPreviewExternal.OnClickSelectDocumentRecipient
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.SelectRecipientClick, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SelectRecipientClick, Nothing)
     End Sub
 
     ''' <summary>

@@ -325,8 +325,8 @@ Namespace CreditorClaims
 
                 ' If the main window shows another case, it is switched to this panel's case. The
                 ' outgoing registry opened below then contains the rows just added.
-                If manualMailOutId <> CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId Then
-                    CType(AMABaseController.Instance, IAmaController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
+                If manualMailOutId <> CType(AMABaseController.Instance, MainController).AMAState.ManProcId Then
+                    CType(AMABaseController.Instance, MainController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
                 End If
 
                 ' Opening the mail section, then the outgoing subsection, then refreshing brings
@@ -566,8 +566,8 @@ Namespace CreditorClaims
                 ' The wait cursor is set again because switching sections and refreshing follow.
                 Me.Cursor = Cursors.WaitCursor
 
-                If manualMailOutId <> CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId Then
-                    CType(AMABaseController.Instance, IAmaController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
+                If manualMailOutId <> CType(AMABaseController.Instance, MainController).AMAState.ManProcId Then
+                    CType(AMABaseController.Instance, MainController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
                 End If
 
                 AMABaseController.Instance.DoCommand("MailSection")
@@ -884,7 +884,7 @@ Namespace CreditorClaims
                 ' GetIsScan runs inside this Try. A missing or malformed _taskProps therefore only
                 ' loses the statistic and does not block completing the task.
                 If GetIsScan() Then
-                    CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssAutoReports, Nothing)
+                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssAutoReports, Nothing)
                 End If
             Catch ex As Exception
                 _log_.ErrorFormat("Ошибка при отправке статистики на Google: {0}", ex)
@@ -1233,9 +1233,9 @@ Namespace CreditorClaims
                     Case "О_введении_процедуры"
                         OBVEVO.Interop.Elrolor.PostElrolorMessage(manprocRow.manager_id, manprocRow.procedure_id, manprocRow.deptor_id, Nothing, elrolorClassName)
                         If manprocRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
-                            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssEditCourtBankKU, Nothing)
+                            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssEditCourtBankKU, Nothing)
                         ElseIf manprocRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
-                            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssEditCourtBankFU, Nothing)
+                            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssEditCourtBankFU, Nothing)
                         End If
                     Case "О_собрании_кредиторов"
                         ' The current meeting is looked up by whether the debtor is a builder. IIf
@@ -1668,7 +1668,7 @@ Namespace CreditorClaims
         ''' </summary>
         Protected ReadOnly Property AMAState() As WorkspaceState
             Get
-                Return CType(AMABaseController.Instance, IAmaController).AMAState
+                Return CType(AMABaseController.Instance, MainController).AMAState
             End Get
         End Property
 

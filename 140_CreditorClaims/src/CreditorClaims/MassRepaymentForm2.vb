@@ -9,7 +9,7 @@ Namespace CreditorClaims
 
 #Region " Поля "
         Public Shared _logger As log4net.ILog = log4net.LogManager.GetLogger(GetType(MassRepaymentForm2)) 'Класс, с помощью которого ведётся лог
-        Private _controller As IAmaController
+        Private _controller As MainController
         Private ReadOnly _procId As Guid
         Private ReadOnly _procedureId As Guid
         Private ReadOnly _dificationId As Guid
@@ -20,10 +20,10 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Resolves the controller on first use and keeps it for the life of the form.
         ''' </summary>
-        Private ReadOnly Property GetController() As IAmaController
+        Private ReadOnly Property GetController() As MainController
             Get
                 If _controller Is Nothing Then
-                    _controller = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+                    _controller = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
                 End If
 
                 Return _controller
@@ -104,7 +104,7 @@ Namespace CreditorClaims
         ''' </summary>
         Public Sub OpenExcel(ByVal json As String) Implements OBVEVO.WebForms.Interfaces.IMassPaymentExternal.OpenExcel
             ' Reads the controller instance directly rather than through GetController.
-            Dim manProcId As Guid = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState.ManProcId
+            Dim manProcId As Guid = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId
             Using formPeriod As New GARTARO.Data.CS.CustomMessageBox.Forms.FormPeriodSelection(manProcId, GARTARO.Data.CS.CustomMessageBox.Controller.PeriodSelectionController.GetSettingsForMassRepayment())
                 If formPeriod.ShowDialog(Me) <> System.Windows.Forms.DialogResult.OK Then
                     Exit Sub

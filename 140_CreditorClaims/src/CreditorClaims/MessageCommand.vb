@@ -27,7 +27,7 @@ Namespace CreditorClaims
         End Sub
 
         Private Overloads Sub Executed(ByVal message As OBVEVO.UI.MessageObject)
-            Dim DMCnt = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+            Dim DMCnt = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
             ' Stays True for every handled type, so "mails_opened" is recorded once per opened
             ' message. It is set to False for unknown types and for broadcast messages whose title
             ' holds the marker text.
@@ -139,7 +139,7 @@ Namespace CreditorClaims
             If (queries.AnalyticsQuery.Count = 0) Then Return
             Dim rowAQ = queries.AnalyticsQuery(0)
 
-            Dim amaController = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+            Dim amaController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
 
             ' An access value of 1 first switches to the web request history view. A(rowAQ) is
             ' called for every access value.
@@ -186,7 +186,7 @@ Namespace CreditorClaims
                 ' the debtor or deleted the procedure, because either change alters the list.
                 If (procedureForm.ShowDialog(Controller) = DialogResult.OK) OrElse (procedureForm.LastAction = ProcedureChange.DeptorChanged) OrElse (procedureForm.LastAction = ProcedureChange.ProcedureDelete) Then
 
-                    CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoCommand("RefreshProcedureList")
+                    CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoCommand("RefreshProcedureList")
                 End If
             End If
         End Sub
@@ -357,7 +357,7 @@ Namespace CreditorClaims
                 Exit Sub
             End If
 
-            CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).A(
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).A(
                 managerProcedure.manager_id, managerProcedure.deptor_id, managerProcedure.procedure_id)
 
             Dim templateId = Guid.Empty
@@ -438,12 +438,12 @@ Namespace CreditorClaims
 
                 ' The analytics-section flag is set before the view switch so the switched-to view
                 ' sees it.
-                CType(Controller.Controller, IAmaController).AMAState.IsAnalyticsSectionEnter = True
+                CType(Controller.Controller, MainController).AMAState.IsAnalyticsSectionEnter = True
 
                 Select Case (Convert.ToInt32(rowAQ.access))
                     Case 1
                         OBVEVO.UIBase.AMABaseController.Instance.DoCommand("AnalyticsRequestHistoryWEB")
-                        Dim aq = CType(CType(CType(OBVEVO.UIBase.AMABaseController.Instance, App.Messaging.RequestHistoryWebController), IAmaController).AMAState.ContentView, App.Payments.RequestHistoryPage)
+                        Dim aq = CType(CType(CType(OBVEVO.UIBase.AMABaseController.Instance, App.Messaging.RequestHistoryWebController), MainController).AMAState.ContentView, App.Payments.RequestHistoryPage)
 
                 End Select
             Catch ex As Exception

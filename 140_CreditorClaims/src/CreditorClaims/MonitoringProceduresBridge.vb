@@ -18,7 +18,7 @@ Namespace CreditorClaims
         ''' both.
         ''' </summary>
         Public Sub OpenManagerProcedureListDoc() Implements IMonitoringProceduresBridge.OpenManagerProcedureListDoc
-            Dim controller = DirectCast(AMABaseController.Instance, IAmaController)
+            Dim controller = DirectCast(AMABaseController.Instance, MainController)
             ReportBO.PrintManagerProcedureList(controller.AMAState.MainForm.ProceduresList)
             GoogleAnalytics.Instance().SendAction("Процедура", "Печать списка процедур", "Таблица Excel")
             controller.DoSendStatisticToDatamart(DMStatisticSections.dmssPrintList, Nothing)

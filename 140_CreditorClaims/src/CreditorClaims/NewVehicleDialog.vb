@@ -30,7 +30,7 @@ Public Class NewVehicleDialog
     End Sub
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
     ''' <summary>

@@ -299,7 +299,7 @@ Namespace CreditorClaims
                 ' Cancelling deletes the record and logs the deletion.
                 ContactDS.Contact.AddContactRow(ContactRow)
                 ContactBO.Create(ContactDS, Nothing)
-                ContactController.AddLogsForDataSet(ContactDS, "Создана запись ", CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+                ContactController.AddLogsForDataSet(ContactDS, "Создана запись ", CType(AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
                 If EfrsbSetting Then
                     eForm = EfrsbSetting
                 End If
@@ -441,7 +441,7 @@ Namespace CreditorClaims
                 End If
                 ContactDS.Contact.AddContactRow(ContactRow)
                 ContactBO.Create(ContactDS, Nothing)
-                ContactController.AddLogsForDataSet(ContactDS, "Создана запись ", CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+                ContactController.AddLogsForDataSet(ContactDS, "Создана запись ", CType(AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
                 If EfrsbSetting Then
                     eForm = EfrsbSetting
                 End If

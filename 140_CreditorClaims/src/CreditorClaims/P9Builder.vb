@@ -92,8 +92,8 @@ Namespace CreditorClaims
             Dim deptorAccountBridge As New DebtorAccountBridge()
             ' The dialog takes the debtor and procedure ids from AMAState rather than from
             ' DeptorID and ManProcId. It also gets the debtor's current accounts, loaded here.
-            Dim debtorId As Guid = CType(AMABaseController.Instance, IAmaController).AMAState.DebtorID
-            Dim procId As Guid = CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId
+            Dim debtorId As Guid = CType(AMABaseController.Instance, MainController).AMAState.DebtorID
+            Dim procId As Guid = CType(AMABaseController.Instance, MainController).AMAState.ManProcId
             Dim deptorAccounts As DeptorAccountDS = DeptorAccountBO.GetByDeptorId(debtorId)
             Return New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, WorkspaceState.MaxSupportDate, CType(deptorAccountBridge, IDebtorAccountBridge), deptorAccounts, procId, debtorId, WorkspaceState.CurrentUser.Id, True, False, False)
 
@@ -187,7 +187,7 @@ Namespace CreditorClaims
                 ContactBO.Create(creditorDs, Nothing)
 
                 ContactController.AddLogsForDataSet(creditorDs, "Создана запись ",
-                                                CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+                                                CType(AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
 
                 ' The user check runs only when both flags are set. Otherwise the stored row is
                 ' returned unchecked.
@@ -302,7 +302,7 @@ Namespace CreditorClaims
                 ContactBO.Create(creditorDs, Nothing)
 
                 ContactController.AddLogsForDataSet(creditorDs, "Создана запись ",
-                                                CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+                                                CType(AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
 
 
                 ' From here on, nameIsEmpty equals eEfrsbSetting. It is true if the caller asked

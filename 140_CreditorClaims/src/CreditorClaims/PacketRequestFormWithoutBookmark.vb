@@ -115,7 +115,7 @@ Partial Public Class PacketRequestForm
 
     Private ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -434,7 +434,7 @@ Partial Public Class PacketRequestForm
     ''' Request groups other than these three send no statistic.
     ''' </summary>
     Private Sub TransitStatisticToDatamart()
-        Dim curViewModel = CType(AMABaseController.Instance, IAmaController)
+        Dim curViewModel = CType(AMABaseController.Instance, MainController)
         Select Case _requestGroup
             Case PartyKind.Debtor
                 curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestDebtor, Nothing)
@@ -489,7 +489,7 @@ Partial Public Class PacketRequestForm
     Private Sub _backgroundWorker_RunWorkerCompleted(sender As Object, e As ComponentModel.RunWorkerCompletedEventArgs)
         Progress.CloseP()
 
-        Dim curViewModel = CType(AMABaseController.Instance, IAmaController)
+        Dim curViewModel = CType(AMABaseController.Instance, MainController)
         Select Case _requestGroup
             Case PartyKind.Debtor
                 curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestPrintDebtor, Nothing)
@@ -1733,7 +1733,7 @@ Partial Public Class PacketRequestForm
     Public Sub OnEditRequestCompleted(sender As Object, e As ComponentModel.RunWorkerCompletedEventArgs)
         Progress.CloseP()
 
-        Dim curViewModel = CType(AMABaseController.Instance, IAmaController)
+        Dim curViewModel = CType(AMABaseController.Instance, MainController)
         Select Case _requestGroup
             Case PartyKind.Debtor
                 curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestEdit, Nothing)
@@ -1964,12 +1964,12 @@ Partial Public Class PacketRequestForm
     End Sub
 
     Public Sub OnAttachSign() Implements IExternalPacketRequest.OnAttachSign
-        Dim curViewModel = CType(AMABaseController.Instance, IAmaController)
+        Dim curViewModel = CType(AMABaseController.Instance, MainController)
         curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestClickAttachSign, Nothing)
     End Sub
 
     Public Sub OnAddCopyOfMarriageCertificate() Implements IExternalPacketRequest.OnAddCopyOfMarriageCertificate
-        Dim curViewModel = CType(AMABaseController.Instance, IAmaController)
+        Dim curViewModel = CType(AMABaseController.Instance, MainController)
         curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestClickAddCopyOfMarriageCertificate, Nothing)
     End Sub
 

@@ -1123,9 +1123,9 @@ Public Class PacketRequestHost
 
     Public Sub SendStatisticToDatamart(ByVal section As DMStatisticSections) _
         Implements IPacketRequestBridge.SendStatisticToDatamart
-        Dim controller As IAmaController =
-                TryCast(AMABaseController.Instance, IAmaController)
-        ' Statistics are skipped without notice when the base controller is not an IAmaController.
+        Dim controller As MainController =
+                TryCast(AMABaseController.Instance, MainController)
+        ' Statistics are skipped without notice when the base controller is not an MainController.
         controller?.DoSendStatisticToDatamart(section, Nothing)
     End Sub
 

@@ -257,7 +257,7 @@ Public Class PersonFinancialParamsForm
     End Function
 
     Public Sub OnCheckNotIncludedReport() Implements IExternalPersonParamsFinanaliz.OnCheckNotIncludedReport
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.FinanalizNotIncludedReportCheck, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FinanalizNotIncludedReportCheck, Nothing)
     End Sub
 
     Private Sub ButtonOk_Click(sender As Object, e As EventArgs) Handles ButtonOk.Click
@@ -289,7 +289,7 @@ Public Class PersonFinancialParamsForm
             BO.DeptorBO.Update(UeDBDS, BO.DeptorBO.NeedUseNewMethod(Launcher.GenerationMode.Default2))
         End If
 
-        Dim baseController = CType(AMABaseController.Instance, IAmaController)
+        Dim baseController = CType(AMABaseController.Instance, MainController)
         baseController.DoSendStatisticToDatamart(DMStatisticSections.FinanalizLegalEntity, Nothing)
 
         ' DialogResult is set before Close so the caller sees OK rather than Cancel.

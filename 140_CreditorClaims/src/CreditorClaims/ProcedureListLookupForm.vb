@@ -66,7 +66,7 @@ Public Class ProcedureListLookupForm
 
    Private ReadOnly Property AMAState() As WorkspaceState
       Get
-         Return DirectCast(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState
+         Return DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
       End Get
    End Property
 

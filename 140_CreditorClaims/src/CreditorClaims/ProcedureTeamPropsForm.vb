@@ -130,7 +130,7 @@ Public Class ProcedureTeamPropsForm
 
     Protected ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -809,7 +809,7 @@ Public Class ProcedureTeamPropsForm
             End If
 
             If Not manProcTeamRow.is_terminated AndAlso cbTerminated.Created Then
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.ManagerTerminatedVoluntarily, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ManagerTerminatedVoluntarily, Nothing)
             End If
 
             Dim newContract1 As String = GetContractValue()
@@ -919,7 +919,7 @@ Public Class ProcedureTeamPropsForm
                 BO.ManagerProcedureTeamBO.Update(_dsManProcTeam)
             Else
                 BO.ManagerProcedureTeamBO.Create(_dsManProcTeam, Nothing)
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CuratorRegisterManagersTeam, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CuratorRegisterManagersTeam, Nothing)
             End If
             ' For a new record, the id is read from the row after Create and used to link the
             ' generated claims.
@@ -948,7 +948,7 @@ Public Class ProcedureTeamPropsForm
                 AMAState.CurrentSection = "RegistryClaimCurSection"
                 AMABaseController.Instance.DoCommand("Refresh")
 
-                Dim cashOpGrid As Xceed.Grid.GridControl = CType(AMABaseController.Instance, IAmaController).AMAState.ContentView.ContentViewState.GridControl.Grid
+                Dim cashOpGrid As Xceed.Grid.GridControl = CType(AMABaseController.Instance, MainController).AMAState.ContentView.ContentViewState.GridControl.Grid
                 cashOpGrid.SelectedRows.Clear()
 
                 ' Each new claim is located in the grid by name, sum and date. When several rows

@@ -22,7 +22,7 @@ Public Class ProcedureTemplateController
 
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return CType(Instance, IAmaController).AMAState
+            Return CType(Instance, MainController).AMAState
         End Get
     End Property
 

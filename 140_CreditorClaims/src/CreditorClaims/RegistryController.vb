@@ -318,7 +318,7 @@ Namespace CreditorClaims
 				Return
 			End If
 
-			Dim manProcId As System.Guid = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState.ManProcId
+			Dim manProcId As System.Guid = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId
 
 			Using periodForm As New GARTARO.Data.CS.CustomMessageBox.Forms.FormPeriodSelection(manProcId, GARTARO.Data.CS.CustomMessageBox.Controller.PeriodSelectionController.GetSettingsForHistory())
 				Dim periodDialogResult As DialogResult = periodForm.ShowDialog(MyBase.AMAState.MainForm)
@@ -396,7 +396,7 @@ Namespace CreditorClaims
 		End Function
 
 		Private Shared Sub SendStatistic(ByVal section As Interop.Datamart.DMStatisticSections)
-			CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(section, Nothing)
+			CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(section, Nothing)
 		End Sub
 		Public Class Actions2
 			Public Shared RegistryClaimSection As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("RegistryClaimCurSection", "Текущие требования", "claim-list.png", OBVEVO.UIBase.ActionTypes.Section)

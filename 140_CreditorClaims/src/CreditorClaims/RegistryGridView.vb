@@ -84,7 +84,7 @@ Partial Public Class RegistryGridView
 #Region " Вспомогательные процедуры "
 
 	Protected Shared Sub SendDatamartStatistic()
-		CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.important_siobr_menu, Nothing)
+		CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.important_siobr_menu, Nothing)
 	End Sub
 
 	Public Class QueueOrderComparer

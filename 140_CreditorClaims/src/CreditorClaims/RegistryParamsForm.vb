@@ -193,7 +193,7 @@ Public Class RegistryParamsForm
                 Common.Settings.Instance.DoNotShowMessageAboutCountryInRegistry = messageBox.DontShowAgain
             End If
 
-            Dim _uiBase As IAmaController = DirectCast(UIBase.AMABaseController.Instance, IAmaController)
+            Dim _uiBase As MainController = DirectCast(UIBase.AMABaseController.Instance, MainController)
             Dim byQueues = cbQueue1.Checked OrElse cbQueue2.Checked OrElse cbQueue3.Checked OrElse (_isPriorLiquidationQuotaActive AndAlso cbQueueB.Checked)
             ' Each selected group produces its own document, progress window and, when storing,
             ' its own save dialog.

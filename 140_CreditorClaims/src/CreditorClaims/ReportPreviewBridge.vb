@@ -398,7 +398,7 @@ Namespace CreditorClaims
                     IO.File.Move(pathReport, newFileName)
                     backupDone = True
                 Catch ex As IO.IOException
-                    OBVEVO.Common.Alert.Info(CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState.MainForm, "Действие не может быть выполнено, так как отчет открыт в Word. Закройте файл с отчетом и повторите попытку.")
+                    OBVEVO.Common.Alert.Info(CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.MainForm, "Действие не может быть выполнено, так как отчет открыт в Word. Закройте файл с отчетом и повторите попытку.")
                     backupDone = False
                 End Try
             Else
@@ -435,7 +435,7 @@ Namespace CreditorClaims
         End Function
 
         Public Sub SendStatusChangeStatistic(status As ReportStatus) Implements IReportPreviewBridge.SendStatusChangeStatistic
-            Dim controller = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+            Dim controller = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
             ' Statuses not listed here send no statistic.
             Select Case status
                 Case ReportStatus.Checked
@@ -608,7 +608,7 @@ Namespace CreditorClaims
             Dim dmss As Interop.Datamart.DMStatisticSections
             ' Enum.TryParse accepts any numeric string, even one that matches no defined member.
             If [Enum].TryParse(CStr(statusId), dmss) Then
-                Dim controller = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+                Dim controller = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
                 controller.DoSendStatisticToDatamart(dmss, Nothing)
             End If
         End Sub

@@ -28,7 +28,7 @@ Public Class ReportPreviewLauncher
     ''' nothing.
     ''' </summary>
     Private Shared Sub triggerMassReportAction(actionId As String)
-        Dim controller = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+        Dim controller = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
 
         Select Case actionId
             Case "OpenManagerProps" : controller.OpenManagerProps()
@@ -74,9 +74,9 @@ Public Class ReportPreviewLauncher
         ' Only the realization and observation report types send statistics. Any other type sends
         ' none.
         If reportType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization) Then
-            CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.dmRealizationCurrentClaims, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.dmRealizationCurrentClaims, Nothing)
         ElseIf reportType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew) Then
-            CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.dmObservationCurrentClaims, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.dmObservationCurrentClaims, Nothing)
         End If
 
         ' Navigation runs after the preview closes, and only on OK with a non-empty section.
@@ -118,7 +118,7 @@ Public Class ReportPreviewLauncher
 
         ' Unlike the standard preview, only the realization type sends statistics here.
         If reportType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization) Then
-            CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.dmRealizationCurrentClaims, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.dmRealizationCurrentClaims, Nothing)
         End If
 
         If oForm.ShowDialog(owner) = DialogResult.OK Then

@@ -82,7 +82,7 @@ Public Class SaleObjectKmBridge : Implements ISaleObjectKMBridge
         ff.ShowDialog()
         ' Ignore opens the link and returns False. Any other result returns True.
         If ff.DialogResult = DialogResult.Ignore Then
-            Dim controller As IAmaController = CType(AMABaseController.Instance, IAmaController)
+            Dim controller As MainController = CType(AMABaseController.Instance, MainController)
             controller.OpenLink()
             Return False
         End If : Return True

@@ -41,7 +41,7 @@ Partial Public Class SectionTaskPane
 	End Property
 	Protected ReadOnly Property AMAState() As WorkspaceState
 		Get
-			Return CType(AMABaseController.Instance, IAmaController).AMAState
+			Return CType(AMABaseController.Instance, MainController).AMAState
 		End Get
 	End Property
 	Private ReadOnly Property CurrentSection() As String

@@ -19,7 +19,7 @@ Namespace CreditorClaims
         Private _resolutionUrl As String
         Private _resolutionFileName As String
         Private _arbitrDocType As String
-        Private mainController As IAmaController = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+        Private mainController As MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
         Private _claimForm As Boolean
         Private _scale As Double = 1
 

@@ -143,7 +143,7 @@ Public Class SubsidiaryBridge : Implements ISubsidiaryBridge
     ''' Открытие Заявки в суд
     ''' </summary>
     Public Sub OpenPacketRequest(manProcId As Guid, owner As Form) Implements ISubsidiaryBridge.OpenPacketRequest
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.OpenPacketRequestForm, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenPacketRequestForm, Nothing)
         Dim requestForm As New PacketRequestForm(manProcId, PartyKind.Subsidiary, Nothing)
         requestForm.ShowDialog(owner)
     End Sub
@@ -275,7 +275,7 @@ Public Class SubsidiaryBridge : Implements ISubsidiaryBridge
     ''' Статистика
     ''' </summary>
     Public Sub SendDatamartStatistic(StatisticSection As DMStatisticSections) Implements ISubsidiaryBridge.SendDatamartStatistic
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(StatisticSection, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(StatisticSection, Nothing)
     End Sub
 
     ''' <summary>

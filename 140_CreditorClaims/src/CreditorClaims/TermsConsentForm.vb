@@ -27,11 +27,11 @@ Namespace CreditorClaims
         Private Property AMAState As WorkspaceState
             Get
                 ' This throws InvalidCastException if the controller instance does not implement
-                ' IAmaController.
-                Return DirectCast(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState
+                ' MainController.
+                Return DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
             End Get
             Set(value As WorkspaceState)
-                DirectCast(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState = value
+                DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState = value
             End Set
         End Property
 

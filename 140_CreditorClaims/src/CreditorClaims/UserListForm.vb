@@ -57,7 +57,7 @@ Public Class UserListForm
     End Sub
 
     Private Sub btnNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNew.Click
-        Dim aBaseController As IAmaController = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+        Dim aBaseController As MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
         aBaseController.DoSendStatisticToDatamart( _
                 Interop.Datamart.DMStatisticSections.dsSettingsUserNew, Nothing)
         Dim form As UserPropertiesForm = New UserPropertiesForm()
@@ -88,7 +88,7 @@ Public Class UserListForm
         Try
             OBVEVO.Data.BO.UserBO.Delete(user_id)
             ' Sent only when Delete returned without an exception.
-            CType([GALRIRIX].AMA.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart( _
+            CType([GALRIRIX].AMA.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart( _
                     Interop.Datamart.DMStatisticSections.dsSettingsUserDelete, Nothing)
         Catch ex As System.Exception
             OBVEVO.Common.Alert.ShowErrorBox(ex)

@@ -109,7 +109,7 @@ Partial Public Class DebtorForm
             SaveDebtor(Me, Nothing)
         End If
 
-        CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ANKETA_PACEGE, Nothing)
+        CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ANKETA_PACEGE, Nothing)
         Dim frm = New PacketRequestForm(_debtorId2, _caseId, _debtorId, _managerProcedureId, PartyKind.Spouse, Nothing)
         frm.ShowDialog(Me)
         LoadDebtor2()

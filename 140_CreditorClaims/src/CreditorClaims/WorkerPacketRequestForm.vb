@@ -45,7 +45,7 @@ Public Class WorkerPacketRequestForm
     Private _printWorker As BackgroundWorker
     Private ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
     Sub New(debtorId As Guid, monId As Guid, requestType As TypeWorkerPacketRequest)
@@ -142,7 +142,7 @@ Public Class WorkerPacketRequestForm
     ''' </summary>
     Public Sub OnOpenRequestWordCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
         Progress.CloseP()
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(36, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(36, Nothing)
         GoogleAnalytics.Instance().SendAction("Пакетная генерация запросов", "Редактирование", $"Редактирование {If(Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification, "Уведомления", "Приказа")} об увольнении сотрудников")
         Me.Enabled = True
     End Sub
@@ -313,7 +313,7 @@ Public Class WorkerPacketRequestForm
     ''' statistic; other values do nothing.
     ''' </summary>
     Public Sub OnSelectT8TemplateType(t8TemplateType As Integer) Implements IWorkersPacketRequestExternal.OnSelectT8TemplateType
-        Dim form = CType(AMABaseController.Instance, IAmaController)
+        Dim form = CType(AMABaseController.Instance, MainController)
         If [Enum].IsDefined(GetType(TypeWorkerPacketRequest), t8TemplateType) Then
             Select Case CType(t8TemplateType, TypeWorkerPacketRequest)
                 Case TypeWorkerPacketRequest.PacketDismissOrder
@@ -345,7 +345,7 @@ Public Class WorkerPacketRequestForm
 
     Private Sub PrintWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
         Progress.CloseP()
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(35, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(35, Nothing)
         GoogleAnalytics.Instance().SendAction("Пакетная генерация запросов", "Печать", $"Печать {If(Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification, "Уведомления", "Приказа")} об увольнении сотрудников")
         Me.Enabled = True
     End Sub
@@ -656,11 +656,11 @@ Public Class WorkerPacketRequestForm
             Me.Close()
 
             Me.Cursor = Cursors.WaitCursor
-            Dim currentProcedureId = CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId
+            Dim currentProcedureId = CType(AMABaseController.Instance, MainController).AMAState.ManProcId
             ' If the workspace shows another procedure, it is switched to this form's one, so the
             ' new rows are in the list being refreshed.
             If Not procedureId = currentProcedureId Then
-                CType(AMABaseController.Instance, IAmaController).SetProcedureByManProcId(Me._managerId, Me._debtorId, Me._procedureId)
+                CType(AMABaseController.Instance, MainController).SetProcedureByManProcId(Me._managerId, Me._debtorId, Me._procedureId)
             End If
             AMABaseController.Instance.DoCommand("MailSection")
             AMABaseController.Instance.DoCommand("MailOutSection")

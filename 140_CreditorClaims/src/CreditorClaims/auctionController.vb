@@ -390,14 +390,14 @@ End Namespace
 Namespace Addresses
 Public Class DataMartStatistic : Implements OBVEVO.Domain.Interfaces.IDataMartStatistic
 
-    Private Shared _controller As CreditorClaims.IAmaController
+    Private Shared _controller As ManagerProcedureForms.MainController
 
-    Private Shared ReadOnly Property GetController As CreditorClaims.IAmaController
+    Private Shared ReadOnly Property GetController As ManagerProcedureForms.MainController
         Get
             If _controller Is Nothing Then
                 ' Resolved once and kept; DirectCast throws if the base controller instance does
-                ' not implement IAmaController.
-                _controller = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, CreditorClaims.IAmaController)
+                ' not implement MainController.
+                _controller = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController)
             End If
             Return _controller
         End Get

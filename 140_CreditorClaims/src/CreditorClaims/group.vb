@@ -29,7 +29,7 @@ Public Class SectionGroup
 
 	Protected ReadOnly Property AMAState() As WorkspaceState
 		Get
-			Return CType(AMABaseController.Instance, IAmaController).AMAState
+			Return CType(AMABaseController.Instance, MainController).AMAState
 		End Get
 	End Property
 	Public Overrides ReadOnly Property CanBeSelected() As Boolean

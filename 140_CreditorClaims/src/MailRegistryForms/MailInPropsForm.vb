@@ -849,7 +849,7 @@ Public Class MailInPropsForm
 
     Private Sub btnOk_Click(sender As Object, e As EventArgs) Handles btnOk.Click
         Dim withoutReply As Boolean
-        Dim controller As IAmaController
+        Dim controller As MainController
         Try
             If Common.g_IsEnterprise AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
@@ -905,7 +905,7 @@ Public Class MailInPropsForm
             item.Save(GetMailFolder(True))
         Next
         _newFiles.Clear()
-        controller = CType(AMABaseController.Instance, IAmaController)
+        controller = CType(AMABaseController.Instance, MainController)
         If _isNew Then
             controller.DoSendStatisticToDatamart(DMStatisticSections.MailIn, Nothing)
         End If
@@ -1091,7 +1091,7 @@ Public Class MailInPropsForm
                     _mailInRow.claim_id = claim.claim_id
                     MailInBO.Update(_mailDS, Nothing)
                 End If
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.MailInCreditorClaim, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MailInCreditorClaim, Nothing)
                 Close()
         End Select
         Me.Hide()
@@ -1582,7 +1582,7 @@ Public Class MailInPropsForm
 
     Private Sub btnEVRONO_Click(sender As Object, e As EventArgs) Handles btnEVRONO.Click
         If lstItems.SelectedItem IsNot Nothing Then
-            Dim controller = CType(AMABaseController.Instance, IAmaController)
+            Dim controller = CType(AMABaseController.Instance, MainController)
             controller?.DoSendStatisticToDatamart(DMStatisticSections.EvronoForm, Nothing)
             Dim item = CType(lstItems.SelectedItem, ItemListFile)
             If CInt(comboTypeRequest.SelectedValue) = 3 Then

@@ -829,7 +829,7 @@ Public Class MailOutForm
             BO.MailOutBO.Update(_OldEnvelope, Nothing, Nothing)
         End If
 
-        Dim mainForm = DirectCast(AMABaseController.[Instance], CreditorClaims.IAmaController)
+        Dim mainForm = DirectCast(AMABaseController.[Instance], ManagerProcedureForms.MainController)
         If Not _includeReportOtherDataCurrentState AndAlso cbInReportOtherData.Checked Then
             mainForm.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.P_HAS_SHOW_OTHER_DATA_IN_MANAGER_REPORT, Nothing)
         End If
@@ -1644,7 +1644,7 @@ Public Class MailOutForm
             Close()
             DialogResult = DialogResult.Retry
             Dim nextForm As New MailOutForm(_manprocId, Guid.Empty, _usageRole, Nothing, False, False, txtDocumentName.Text, CInt(comboTypeRequest.SelectedValue))
-            nextForm.ShowDialog(DirectCast(AMABaseController.Instance, CreditorClaims.IAmaController).AMAState.MainForm)
+            nextForm.ShowDialog(DirectCast(AMABaseController.Instance, ManagerProcedureForms.MainController).AMAState.MainForm)
             DialogResult = DialogResult.OK
         End If
     End Sub

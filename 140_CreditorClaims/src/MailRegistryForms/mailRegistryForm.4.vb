@@ -304,7 +304,7 @@ Partial Public Class MailRegistryForm
                         ' form.
                         If Me.IsNoReturnEnabled Then
                             Me.BindRegistryRow(Me._currentRegistryRow)
-                            Dim SendDMController As IAmaController = CType(AMABaseController.Instance, IAmaController)
+                            Dim SendDMController As MainController = CType(AMABaseController.Instance, MainController)
                             SendDMController.DoSendStatisticToDatamart(CType(10, DMStatisticSections), Nothing)
                             If Me.GetNoReturnValue() = PostalMailHelper.ReturnOption.NoReturn Then
                                 SendDMController.DoSendStatisticToDatamart(CType(235, DMStatisticSections), Nothing)

@@ -358,9 +358,9 @@ Partial Public Class FinanalysisPropsForm
                 If Common.g_IsProPlus Then
                     Dim isAvailable As Boolean = False
                     If IsNew Then
-                        isAvailable = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
+                        isAvailable = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create)
                     Else
-                        isAvailable = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update)
+                        isAvailable = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update)
                     End If
 
                     If Not isAvailable Then
@@ -431,7 +431,7 @@ Partial Public Class FinanalysisPropsForm
     'сгенерировать
     Private Sub FinanalizProps_Print(sender As Object, e As EventArgs) Handles btnGenerate.Click
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -463,7 +463,7 @@ Partial Public Class FinanalysisPropsForm
     ''' </summary>
     Private Sub btnGenerateFictBankrupt_Click(sender As Object, e As EventArgs) Handles btnGenerateFictBankrupt.Click
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -483,7 +483,7 @@ Partial Public Class FinanalysisPropsForm
     ''' </summary>
     Private Sub btnGenerateVUPlan_Click(sender As Object, e As EventArgs) Handles btnGenerateVUPlan.Click
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -496,7 +496,7 @@ Partial Public Class FinanalysisPropsForm
 
     Private Sub GenerateDocument(ByVal generator As BaseGenerator, ByVal docCode As Guid)
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                 Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -558,7 +558,7 @@ Partial Public Class FinanalysisPropsForm
     ''' </summary>
     Private Sub btnAddPeriodEnd_Click(sender As Object, e As EventArgs) Handles btnAddPeriodEnd.Click
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
                 Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -574,7 +574,7 @@ Partial Public Class FinanalysisPropsForm
     ''' </summary>
     Private Sub btnAddPeriodBegin_Click(sender As Object, e As EventArgs) Handles btnAddPeriodBegin.Click
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
                 Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -590,7 +590,7 @@ Partial Public Class FinanalysisPropsForm
     ''' </summary>
     Private Sub btnDelPeriodEnd_Click(sender As Object, e As EventArgs) Handles btnDelPeriodEnd.Click
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
                 Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If
@@ -606,7 +606,7 @@ Partial Public Class FinanalysisPropsForm
     ''' </summary>
     Private Sub btnDelPeriodBegin_Click(sender As Object, e As EventArgs) Handles btnDelPeriodBegin.Click
         Try
-            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
+            If Common.g_IsProPlus AndAlso Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
                 Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
                 Return
             End If

@@ -766,7 +766,7 @@ Namespace Assembly.Views
             Dim licenseKey = LicenseManager2.ContractNumber
             Dim manager As gartaro.datamart.Client.Manager_for_auth = Nothing
             If Not Common.g_IsProPlus Then
-                Dim managerRow = ManagerBO.GetById(Global.ManagerProcedureForms.AmaState.CurrentManagerId).Manager(0)
+                Dim managerRow = ManagerBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId).Manager(0)
                 manager = New gartaro.datamart.Client.Manager_for_auth()
                 manager.name = managerRow.firstname
                 manager.surname = managerRow.lastname
@@ -798,11 +798,11 @@ Namespace Assembly.Views
         End Function
 
         Public Function GetProductEdition() As String Implements IExternalProcedureInfo.GetProductEdition
-            Return Global.ManagerProcedureForms.AmaState.ProductEdition
+            Return Global.CreditorClaims.WorkspaceState.ProductEdition
         End Function
 
         Public Function GetManagerPhone() As String Implements IAssembly.GetManagerPhone
-            Dim ManagerPhone = ManagerBO.GetById(Global.ManagerProcedureForms.AmaState.CurrentManagerId).Manager(0).phone
+            Dim ManagerPhone = ManagerBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId).Manager(0).phone
             Return ManagerPhone
         End Function
 
@@ -826,7 +826,7 @@ Namespace Assembly.Views
             Dim licenseId = LicenseManager2.CurrentLicense.license_id
             Dim LicenseKey = LicenseManager2.ContractNumber
             Dim datamart As New gartaro.datamart.Client(Settings.Instance.DatamartAPILink)
-            Return CStr(New DatamartAuthHelper(DB.g_Connection).TryAuthByToken(datamart, Global.ManagerProcedureForms.AmaState.CurrentManagerId, licenseId,
+            Return CStr(New DatamartAuthHelper(DB.g_Connection).TryAuthByToken(datamart, Global.CreditorClaims.WorkspaceState.CurrentManagerId, licenseId,
                                                                              LicenseKey,
                                                                              Common.g_IsProPlus))
         End Function
@@ -840,7 +840,7 @@ Namespace Assembly.Views
 
                 '--- Насильно пробуем авторизоваться - т.к. мы могли за время сидения в назначении собрания потерять авторизацю
                 Dim datamart As New gartaro.datamart.Client(Settings.Instance.DatamartAPILink)
-                Dim isAuth = New DatamartAuthHelper(DB.g_Connection).TryAuthByToken(datamart, Global.ManagerProcedureForms.AmaState.CurrentManagerId, licenseId,
+                Dim isAuth = New DatamartAuthHelper(DB.g_Connection).TryAuthByToken(datamart, Global.CreditorClaims.WorkspaceState.CurrentManagerId, licenseId,
                                                                                     LicenseKey,
                                                                                     Common.g_IsProPlus)
 
@@ -898,7 +898,7 @@ Namespace Assembly.Views
                     End With
 
                     '--- запись в Поле Номер дела (verdict_id)
-                    Dim man_proc = ManagerProcedureBO.GetById(Global.ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID,
+                    Dim man_proc = ManagerProcedureBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID,
                                                               AMAState.DebtorID)
                     ' The case number is sent only when exactly one manager-procedure row matches.
                     ' With zero rows or several rows it is sent empty.
@@ -979,7 +979,7 @@ Namespace Assembly.Views
                 '--- Пробуем авторизоваться - т.к. мы могли за время сидения в назначилки собрания потерять авторизацю
                 Dim datamart As New gartaro.datamart.Client($"{Settings.Instance.DataMartLink}/api.php")
                 Dim isAuth = New DatamartAuthHelper(DB.g_Connection).TryAuthBySettings(datamart,
-                                                                                       Global.ManagerProcedureForms.AmaState.CurrentManagerId,
+                                                                                       Global.CreditorClaims.WorkspaceState.CurrentManagerId,
                                                                                        licenseId, LicenseKey,
                                                                                        Common.g_IsProPlus)
 
@@ -1047,18 +1047,18 @@ Namespace Assembly.Views
             End If
 
             Dim EmployerCommand = GARTARO.Common.CS.AppCommands.CommonEmployer.Create
-            Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(Global.ManagerProcedureForms.AmaState.CurrentManager, AMAState.ProjectGroup, EmployerCommand)
+            Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, EmployerCommand)
         End Function
 
         Public Function GetSupportIsActive() As Boolean Implements IExternalDocuments.GetSupportIsActive
-            Global.ManagerProcedureForms.AmaState.nks()
+            Global.CreditorClaims.WorkspaceState.nks()
             ' Only dates are compared, so support counts as active through the whole of its last
             ' day.
-            Return Global.ManagerProcedureForms.AmaState.MaxSupportDate.Date >= Date.Now.Date
+            Return Global.CreditorClaims.WorkspaceState.MaxSupportDate.Date >= Date.Now.Date
         End Function
 
         Public Function GetIsLite() As Boolean Implements IExternalDocuments.GetIsLite
-            Global.ManagerProcedureForms.AmaState.nks()
+            Global.CreditorClaims.WorkspaceState.nks()
             Return Common.g_IsLite
         End Function
 

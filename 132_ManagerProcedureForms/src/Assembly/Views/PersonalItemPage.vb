@@ -107,7 +107,7 @@ Public Class PersonalItemPage
         MyBase.IsShowInstruction = True
         ' The controller is created once per page, with the connection and manager current at
         ' construction.
-        _personalPropertyController = New PersonalPropertyController(DB.g_Connection, ManagerProcedureForms.AmaState.CurrentManager.Id)
+        _personalPropertyController = New PersonalPropertyController(DB.g_Connection, CreditorClaims.WorkspaceState.CurrentUser.Id)
     End Sub
 
     Public Overrides Sub LoadView(reset As Boolean)
@@ -684,7 +684,7 @@ Public Class PersonalItemPage
         Dim deptorAccounts As DeptorAccountDS = DeptorAccountBO.GetByDeptorId(MyBase.AMAState.DebtorID, Nothing)
         Dim currentBridge As New DebtorAccountBridge()
         Dim newAccountJson As String = String.Empty
-        Dim formAccount As New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, ManagerProcedureForms.AmaState.MaxSupportDate, currentBridge, deptorAccounts, MyBase.AMAState.ManProcId, MyBase.AMAState.DebtorID, ManagerProcedureForms.AmaState.CurrentManager.Id, False, False, False)
+        Dim formAccount As New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, CreditorClaims.WorkspaceState.MaxSupportDate, currentBridge, deptorAccounts, MyBase.AMAState.ManProcId, MyBase.AMAState.DebtorID, CreditorClaims.WorkspaceState.CurrentUser.Id, False, False, False)
         If formAccount.ShowDialog() = DialogResult.OK Then
             newAccountJson = JsonConvert.SerializeObject(formAccount.DebtorBankAccount)
         End If
@@ -722,7 +722,7 @@ Public Class PersonalItemPage
 
             Dim searchUrl As String = $"{Settings.Instance.ALinkAnalytics}/rest/company"
             ' Support counts as active up to and including the current moment of MaxSupportDate.
-            Dim supportIsActive As Boolean = ManagerProcedureForms.AmaState.MaxSupportDate >= Date.Now
+            Dim supportIsActive As Boolean = CreditorClaims.WorkspaceState.MaxSupportDate >= Date.Now
 
 
             Return JsonConvert.SerializeObject(New SearchSettings With {.Token = searchToken, _
@@ -777,13 +777,13 @@ Public Class PersonalItemPage
                 licenseId = LicenseManager2.CurrentLicense.license_id
             End If
 
-            Dim maxSupportDate = ManagerProcedureForms.AmaState.MaxSupportDate
+            Dim maxSupportDate = CreditorClaims.WorkspaceState.MaxSupportDate
 
             Dim currentDebtorBridge = New DebtorAccountBridge()
 
             ' The claim is tied to _currentItemId, with the same dependency on GetAttachedFiles. A
             ' cancelled form returns Nothing, which the page receives as an empty string.
-            Dim resultClaim = ExpensesForSecuringCollateralPropertyController.OpenFormExpensesForSecuringCollateralProperty(MyBase.AMAState.ManProcId, _currentItemId, claim, helper, licenseId, maxSupportDate, currentDebtorBridge, MyBase.AMAState.DebtorID, ManagerProcedureForms.AmaState.CurrentManager.Id, Me)
+            Dim resultClaim = ExpensesForSecuringCollateralPropertyController.OpenFormExpensesForSecuringCollateralProperty(MyBase.AMAState.ManProcId, _currentItemId, claim, helper, licenseId, maxSupportDate, currentDebtorBridge, MyBase.AMAState.DebtorID, CreditorClaims.WorkspaceState.CurrentUser.Id, Me)
 
             If resultClaim Is Nothing Then
                 Return String.Empty
@@ -801,7 +801,7 @@ Public Class PersonalItemPage
         If Not OBVEVO.Common.Common.g_IsProPlus Then
             Return True
         End If
-        Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, MyBase.AMAState.ProjectGroup, operationSerialized)
+        Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, MyBase.AMAState.ProjectGroup, operationSerialized)
     End Function
 #End Region
 

@@ -31,14 +31,14 @@ Namespace OBVEVO.ServiceAdmin
 
         ''' <summary>
         ''' This is shared, so code outside bindings gets the same text. The date suffix comes from
-        ''' AmaState.MaxSupportDate, not from the status argument.
+        ''' WorkspaceState.MaxSupportDate, not from the status argument.
         ''' </summary>
         Public Shared Function GetTextByStatus(status As StatusRegistred) As String
             Dim statusText As String
             ' The support date is appended only when MaxSupportDate differs from
             ' LicenseInfo.EmptyDate. The date uses the current culture's short date pattern.
-            Dim isShowDate As Boolean = (AmaState.MaxSupportDate <> LicenseInfo.EmptyDate)
-            Dim dateString As String = AmaState.MaxSupportDate.ToShortDateString
+            Dim isShowDate As Boolean = (WorkspaceState.MaxSupportDate <> LicenseInfo.EmptyDate)
+            Dim dateString As String = WorkspaceState.MaxSupportDate.ToShortDateString
             Select Case status
                 Case WorkContext.StatusRegistred.NotRegistred
                     statusText = "Требуется регистрация"
@@ -416,7 +416,7 @@ Namespace OBVEVO.ServiceAdmin
         Public Sub OpenFormDbSettings()
             ' Only PureTrial is blocked. PureTrialExpired and every registered status reach the
             ' settings form.
-            If AmaState.GetStatusRegistred = StatusRegistred.PureTrial Then
+            If WorkspaceState.GetStatusRegistred = StatusRegistred.PureTrial Then
                 Common.Alert.Info(_state.View, "Изменение пути до базы данных недоступно в триальной версии")
                 Exit Sub
             End If
@@ -430,7 +430,7 @@ Namespace OBVEVO.ServiceAdmin
         End Sub
         Public Sub RunWizardDB()
             ' The same gate as OpenFormDbSettings: PureTrialExpired is let through.
-            If AmaState.GetStatusRegistred = StatusRegistred.PureTrial Then
+            If WorkspaceState.GetStatusRegistred = StatusRegistred.PureTrial Then
                 Common.Alert.Info(_state.View, "Мастер настройки базы данных недоступен в триальной версии")
                 Exit Sub
             End If

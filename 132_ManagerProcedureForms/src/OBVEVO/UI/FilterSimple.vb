@@ -40,7 +40,7 @@ Public Class FilterSimple
         End Get
     End Property
 
-    Protected ReadOnly Property AMAState As AmaState
+    Protected ReadOnly Property AMAState As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get

@@ -158,7 +158,7 @@ Partial Public Class MainToolbar
 
     Private Sub UpdateVisibleDemoInfoForTrial()
         labelRemainingDaysDemo.Visibility = Windows.Visibility.Visible
-        Dim timeDemoLeft As TimeSpan = AmaState.MaxTrialDate.Subtract(Date.Now)
+        Dim timeDemoLeft As TimeSpan = WorkspaceState.MaxTrialDate.Subtract(Date.Now)
         Dim remainingDemoTimeText As String
         If timeDemoLeft.Days < 1 Then
             remainingDemoTimeText = "Демо версия, осталось: " + String.Format("{0:00} час. {1:00} мин.", timeDemoLeft.Hours, timeDemoLeft.Minutes)
@@ -280,10 +280,10 @@ End Class
 Public Class MainToolbarState
     Inherits NotifyPropertyChanged
 
-    Private _amaState As AmaState
+    Private _amaState As WorkspaceState
     Private _managerPhoto As Windows.Media.ImageSource
 
-    Public Sub New(state As AmaState)
+    Public Sub New(state As WorkspaceState)
         _amaState = state
     End Sub
 

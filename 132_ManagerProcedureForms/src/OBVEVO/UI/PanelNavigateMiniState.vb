@@ -166,7 +166,7 @@ Public Class AMASection
         End Get
     End Property
 
-    Protected ReadOnly Property AMAState As ManagerProcedureForms.AmaState
+    Protected ReadOnly Property AMAState As CreditorClaims.WorkspaceState
         Get
             ' AMABaseController.Instance must be a MainController, otherwise DirectCast throws
             ' InvalidCastException.
@@ -361,7 +361,7 @@ Public Class ActionSimple
         End Get
     End Property
 
-    Protected ReadOnly Property AMAState As ManagerProcedureForms.AmaState
+    Protected ReadOnly Property AMAState As CreditorClaims.WorkspaceState
         Get
             Return DirectCast(AMABaseController.Instance, MainController).AMAState
         End Get

@@ -85,7 +85,7 @@ Namespace OBVEVO.UI
                                 If Not (F.CurrentAction = ProcedureNotice.ProcedureDelete OrElse F.CurrentAction = ProcedureNotice.MoveProcedure) Then
                                     ' The row is read again after the dialog so that edits made in
                                     ' it are picked up.
-                                    AmaState.CurrentManagerId = Data.BO.ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure.Item(0).manager_id
+                                    WorkspaceState.CurrentManagerId = Data.BO.ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure.Item(0).manager_id
                                 End If
                                 If F.CurrentAction = ProcedureNotice.MoveProcedure OrElse F.CurrentAction = ProcedureNotice.ActionReplacement Then
                                     controller.AMAState.ProcedureID = F.ProcedureId

@@ -27,7 +27,7 @@ Public Partial Class UCMainDebtorProps
         End If
     End Sub
 
-    Private ReadOnly Property CurrentState As AmaState
+    Private ReadOnly Property CurrentState As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get

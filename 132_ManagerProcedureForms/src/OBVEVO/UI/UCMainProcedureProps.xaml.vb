@@ -35,7 +35,7 @@ Public Partial Class UCMainProcedureProps
             ' Skipped after delete or move. Otherwise the lookup expects at least one row for the
             ' id.
             If form.CurrentAction <> ProcedureNotice.ProcedureDelete AndAlso form.CurrentAction <> ProcedureNotice.MoveProcedure Then
-                AmaState.CurrentManagerId = Data.BO.ManagerProcedureBO.GetByManProcId(man_proc_id).ManagerProcedure(0).manager_id
+                WorkspaceState.CurrentManagerId = Data.BO.ManagerProcedureBO.GetByManProcId(man_proc_id).ManagerProcedure(0).manager_id
             End If
             ' After a move or replacement, state switches to the procedure id reported by the
             ' form.
@@ -49,7 +49,7 @@ Public Partial Class UCMainProcedureProps
         End If
     End Sub
 
-    Private ReadOnly Property CurrentState As AmaState
+    Private ReadOnly Property CurrentState As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get

@@ -56,7 +56,7 @@ Partial Public Class UCManagerReportMenu
     ''' Read fresh on every access, so each action uses the procedure that is open at that moment.
     ''' The cast throws if the controller is not a MainController.
     ''' </summary>
-    Private ReadOnly Property CurrentState() As AmaState
+    Private ReadOnly Property CurrentState() As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
@@ -296,7 +296,7 @@ Partial Public Class UCManagerReportMenu
 
         Dim DAO = New MassReportDAO(DB.g_Connection)
 
-        Dim controller = New MassReportController(DAO, Common.g_IsProPlus, AmaState.CurrentManager.Id, AmaState.CurrentManagerId, previewBridge)
+        Dim controller = New MassReportController(DAO, Common.g_IsProPlus, WorkspaceState.CurrentUser.Id, WorkspaceState.CurrentManagerId, previewBridge)
 
         Dim massReportFormFactory = New FormMassReportFactory(controller)
 
@@ -311,7 +311,7 @@ Partial Public Class UCManagerReportMenu
         Dim actionId As Guid = Util.ConvertLongToGuid(action)
         Dim procId As Guid = Util.ConvertLongToGuid(procedureId)
         Dim formProps As New ActionEditForm(managerProcedureId, actionId, procId, _
-                                        CurrentState.MainForm, True, AmaState.CurrentManager.Id, Nothing, "")
+                                        CurrentState.MainForm, True, WorkspaceState.CurrentUser.Id, Nothing, "")
         formProps.ShowDialog(CurrentState.MainForm)
     End Sub
 
@@ -331,7 +331,7 @@ Partial Public Class UCManagerReportMenu
         Dim externalManagement As Boolean = managerProcedureType.Equals(DBCommon.ManagerProcedureType.ExternalManagement) _
                                             OrElse managerProcedureType.Equals(DBCommon.ManagerProcedureType.ExternalManagementNew)
 
-        Using dialog As New MailOutDialog(CurrentState.ManProcId, AmaState.CurrentManager.Id, externalManagement)
+        Using dialog As New MailOutDialog(CurrentState.ManProcId, WorkspaceState.CurrentUser.Id, externalManagement)
             If dialog.ShowDialog(CurrentState.MainForm) = DialogResult.OK Then
                 ' The main view is refreshed only when the dialog is confirmed and a mail-out was
                 ' added.
@@ -381,7 +381,7 @@ Partial Public Class UCManagerReportMenu
             End If
 
 
-            Dim prc = New FinancialReportGenerator(CurrentState.ManProcId, AmaState.CurrentManagerId, CurrentState.DebtorID, AmaState.CurrentManager.Id, True, formAnalysisFinancialCondition._modelJson, CurrentState.MainForm)
+            Dim prc = New FinancialReportGenerator(CurrentState.ManProcId, WorkspaceState.CurrentManagerId, CurrentState.DebtorID, WorkspaceState.CurrentUser.Id, True, formAnalysisFinancialCondition._modelJson, CurrentState.MainForm)
             Dim frmProgress = New FormProgress("Генерация документа", prc)
             frmProgress.StartPosition = FormStartPosition.CenterParent
             ' Start is called before the progress dialog opens, because ShowDialog blocks until
@@ -401,7 +401,7 @@ Partial Public Class UCManagerReportMenu
             ' register directly.
             If Common.g_IsProPlus Then
 
-                If (Not (Global.GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, CurrentState.ProjectGroup, Global.GARTARO.Common.CS.AppCommands.CommonEmployer.Create))) Then
+                If (Not (Global.GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, CurrentState.ProjectGroup, Global.GARTARO.Common.CS.AppCommands.CommonEmployer.Create))) Then
                     Alert.Warning(CurrentState.MainForm, Global.GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
                     Return
                 End If
@@ -412,7 +412,7 @@ Partial Public Class UCManagerReportMenu
             Return
         End Try
 
-        Dim frmTable = New CreditorRegistryForm(CurrentState.ManProcId, AmaState.CurrentManagerId, CurrentState.ProcedureID, CurrentState.DebtorID, AmaState.CurrentManager.Id)
+        Dim frmTable = New CreditorRegistryForm(CurrentState.ManProcId, WorkspaceState.CurrentManagerId, CurrentState.ProcedureID, CurrentState.DebtorID, WorkspaceState.CurrentUser.Id)
         Dim dr = frmTable.ShowDialog(CurrentState.MainForm)
 
     End Sub

@@ -135,7 +135,7 @@ Public Class UCMenuState
 
             ' Both pure trial states lose data mart access. The same flag also gates the
             ' living-wage lookup.
-            Dim isAccessToDatamart As Boolean = AmaState.GetStatusRegistred <> WorkContext.StatusRegistred.PureTrial AndAlso AmaState.GetStatusRegistred <> WorkContext.StatusRegistred.PureTrialExpired
+            Dim isAccessToDatamart As Boolean = WorkspaceState.GetStatusRegistred <> WorkContext.StatusRegistred.PureTrial AndAlso WorkspaceState.GetStatusRegistred <> WorkContext.StatusRegistred.PureTrialExpired
 
             _menuItems.Add(New UIAction("Перейти на Витрину данных", "OpenDatamart", isAccessToDatamart))
             _menuItems.Add(New EmptyUIAction)
@@ -176,7 +176,7 @@ Public Class UCMenuState
 
             ' Additional manager activation is offered outside ProPlus unless the status is
             ' PureTrial. PureTrialExpired is not excluded here, unlike at 700.
-            If AmaState.GetStatusRegistred <> WorkContext.StatusRegistred.PureTrial And g_IsProPlus = False Then
+            If WorkspaceState.GetStatusRegistred <> WorkContext.StatusRegistred.PureTrial And g_IsProPlus = False Then
                 users.Add(New UIAction("Активация дополнительного АУ", "AdditionManager"))
             End If
 
@@ -192,14 +192,14 @@ Public Class UCMenuState
 
             Dim export As New List(Of UIActionBase)
             ' Export items are always disabled for guests, whatever the controller reports.
-            export.Add(New UIAction("Экспорт данных по контрагентам", AppMenuCommands.Export.Contacts, Function() CBool(IIf(hasFullAccess AndAlso Not AmaState.IsGuest, Controller.EnabledCommand(AppMenuCommands.Export.Contacts), False))))
+            export.Add(New UIAction("Экспорт данных по контрагентам", AppMenuCommands.Export.Contacts, Function() CBool(IIf(hasFullAccess AndAlso Not WorkspaceState.IsGuest, Controller.EnabledCommand(AppMenuCommands.Export.Contacts), False))))
 
-            export.Add(New UIAction("Экспорт процедуры", AppMenuCommands.Export.Procedure, Function() CBool(IIf(hasFullAccess AndAlso Not AmaState.IsGuest, Controller.EnabledCommand(AppMenuCommands.Export.Procedure), False))))
+            export.Add(New UIAction("Экспорт процедуры", AppMenuCommands.Export.Procedure, Function() CBool(IIf(hasFullAccess AndAlso Not WorkspaceState.IsGuest, Controller.EnabledCommand(AppMenuCommands.Export.Procedure), False))))
 
-            export.Add(New UIAction("Отчет по процедуре в xml", AppMenuCommands.Export.ReportXml, Function() CBool(IIf(hasFullAccess AndAlso Not AmaState.IsGuest, Controller.EnabledCommand(AppMenuCommands.Export.ReportXml), False))))
+            export.Add(New UIAction("Отчет по процедуре в xml", AppMenuCommands.Export.ReportXml, Function() CBool(IIf(hasFullAccess AndAlso Not WorkspaceState.IsGuest, Controller.EnabledCommand(AppMenuCommands.Export.ReportXml), False))))
             ' The label ends in "ФНС" or "N" depending on the setting. The cast throws if the
             ' settings object does not implement IAMAPSettings.
-            export.Add(New UIAction("Отчет по процедуре в формате " & If(CType(Global.GARTARO.Settings.CommonSettings.AMASettings, Global.GARTARO.Settings.Interfaces.IAMAPSettings).IsShowExportProcedureFormatFNS, "ФНС", "N"), AppMenuCommands.Export.ReportXmlN, Function() CBool(IIf(hasFullAccess AndAlso Not AmaState.IsGuest, Controller.EnabledCommand(AppMenuCommands.Export.ReportXmlN), False))))
+            export.Add(New UIAction("Отчет по процедуре в формате " & If(CType(Global.GARTARO.Settings.CommonSettings.AMASettings, Global.GARTARO.Settings.Interfaces.IAMAPSettings).IsShowExportProcedureFormatFNS, "ФНС", "N"), AppMenuCommands.Export.ReportXmlN, Function() CBool(IIf(hasFullAccess AndAlso Not WorkspaceState.IsGuest, Controller.EnabledCommand(AppMenuCommands.Export.ReportXmlN), False))))
 
             _menuItems.Add(New ParentAction("Экспорт", export))
 
@@ -225,16 +225,16 @@ Public Class UCMenuState
             importStandart.Add(New UIAction("Кредиторы", AppMenuCommands.Import.StandartForms.Creditors, EnabledImportExcel))
 
             Dim one77 As New List(Of UIActionBase)()
-            one77.Add(New UIAction("Доходы/Расходы", "AccountTransaction1CImport", Function() CBool(IIf(hasFullAccess AndAlso Not AmaState.IsGuest, Controller.EnabledCommand("AccountTransaction1CImport"), False))))
-            one77.Add(New UIAction("Контрагенты", "Contact1CImport", Function() CBool(IIf(hasFullAccess AndAlso Not AmaState.IsGuest, Controller.EnabledCommand("Contact1CImport"), False))))
-            one77.Add(New UIAction("Конкурсная масса", "Km1CImport", Function() CBool(IIf(hasFullAccess AndAlso Not AmaState.IsGuest, Controller.EnabledCommand("Km1CImport"), False))))
+            one77.Add(New UIAction("Доходы/Расходы", "AccountTransaction1CImport", Function() CBool(IIf(hasFullAccess AndAlso Not WorkspaceState.IsGuest, Controller.EnabledCommand("AccountTransaction1CImport"), False))))
+            one77.Add(New UIAction("Контрагенты", "Contact1CImport", Function() CBool(IIf(hasFullAccess AndAlso Not WorkspaceState.IsGuest, Controller.EnabledCommand("Contact1CImport"), False))))
+            one77.Add(New UIAction("Конкурсная масса", "Km1CImport", Function() CBool(IIf(hasFullAccess AndAlso Not WorkspaceState.IsGuest, Controller.EnabledCommand("Km1CImport"), False))))
 
             Import.Add(New ParentAction("Импорт данных из Excel (универсальный)", universal))
             Import.Add(New ParentAction("Импорт данных из Excel (стандартные формы)", importStandart))
             Import.Add(New ParentAction("Импорт данных из 1С 7.7", one77))
 
             ' Procedure import is additionally withheld from trial manager licences.
-            Import.Add(New UIAction("Импорт процедуры", AppMenuCommands.Import.Procedure, Function() CBool(IIf(hasFullAccess AndAlso Not AmaState.IsGuest AndAlso Not LicenseManager3.IsTrialManager(), Controller.EnabledCommand(AppMenuCommands.Import.Procedure), False))))
+            Import.Add(New UIAction("Импорт процедуры", AppMenuCommands.Import.Procedure, Function() CBool(IIf(hasFullAccess AndAlso Not WorkspaceState.IsGuest AndAlso Not LicenseManager3.IsTrialManager(), Controller.EnabledCommand(AppMenuCommands.Import.Procedure), False))))
 
             _menuItems.Add(New ParentAction("Импорт", Import))
 

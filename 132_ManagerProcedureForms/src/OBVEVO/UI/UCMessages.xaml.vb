@@ -113,7 +113,7 @@ Public Class UCNotificationState
         Using conn As IDbConnection = DB.GetConnectionByConfig()
             DB.OpenDbConnection(conn)
 
-            messagesDT = MessageBO.GetAll(ManagerProcedureForms.AmaState.CurrentManager.Id, conn).Messages
+            messagesDT = MessageBO.GetAll(CreditorClaims.WorkspaceState.CurrentUser.Id, conn).Messages
             ' The analytics query list is loaded only when some row refers to one, which saves a
             ' query otherwise.
             If messagesDT.Cast(Of MessagesDS.MessagesRow)().Any(Function(row As MessagesDS.MessagesRow) row.object_type = 4) Then 'MessagesObjectType.AnalyticsQuery

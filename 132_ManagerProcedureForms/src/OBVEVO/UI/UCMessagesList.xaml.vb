@@ -21,7 +21,7 @@ Partial Public Class UCMessagesList
         Using conn As IDbConnection = DB.GetConnectionByConfig
             DB.OpenDbConnection(conn)
 
-            BO.MessageBO.SetDeletedAll(ManagerProcedureForms.AmaState.CurrentManager.Id, conn)
+            BO.MessageBO.SetDeletedAll(CreditorClaims.WorkspaceState.CurrentUser.Id, conn)
 
             conn.Close()
         End Using

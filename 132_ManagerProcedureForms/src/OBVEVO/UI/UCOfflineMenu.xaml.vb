@@ -70,7 +70,7 @@ Public Class UCOfflineMenuState
         End Get
     End Property
 
-    Public ReadOnly Property AMAState As ManagerProcedureForms.AmaState
+    Public ReadOnly Property AMAState As CreditorClaims.WorkspaceState
         Get
             Return Controller.AMAState
         End Get

@@ -100,7 +100,7 @@ Partial Public Class UCProcedureSelector
                 ' The flag is cleared before registration starts, so no later Refresh, including
                 ' one caused by the list refresh during registration, opens the form again.
                 AutoOpenRegisterForm = False
-                RegisterNewProcedure(AmaState.CurrentManagerId)
+                RegisterNewProcedure(WorkspaceState.CurrentManagerId)
             End If
         End If
     End Sub
@@ -110,7 +110,7 @@ Partial Public Class UCProcedureSelector
         ' Only ProPlus checks the create permission. Every branch marks the event handled.
         If OBVEVO.Common.Common.g_IsProPlus Then
             selectedFolder = Guid.Empty
-            If PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, AppCommands.ManagerProcedure.Create) Then
+            If PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AppCommands.ManagerProcedure.Create) Then
                 RegisterNewProcedure(selectedFolder)
                 e.Handled = True
             Else
@@ -118,7 +118,7 @@ Partial Public Class UCProcedureSelector
                 e.Handled = True
             End If
         Else
-            selectedFolder = AmaState.CurrentManagerId
+            selectedFolder = WorkspaceState.CurrentManagerId
             RegisterNewProcedure(selectedFolder)
 
             e.Handled = True
@@ -142,11 +142,11 @@ Partial Public Class UCProcedureSelector
 
         ' On the ProPlus path the folder arrives empty and is filled from the current manager when
         ' one is set.
-        If sonDoc = Guid.Empty AndAlso AmaState.CurrentManager.ManagerId <> Guid.Empty Then
-            sonDoc = AmaState.CurrentManager.ManagerId
+        If sonDoc = Guid.Empty AndAlso WorkspaceState.CurrentUser.ManagerId <> Guid.Empty Then
+            sonDoc = WorkspaceState.CurrentUser.ManagerId
         End If
 
-        Dim processor = New ProcedureRegistrar(sonDoc, AmaState.CurrentManager.Id)
+        Dim processor = New ProcedureRegistrar(sonDoc, WorkspaceState.CurrentUser.Id)
         Dim registerResult As TempRecordsContainer = processor.RunRegistration()
 
         If registerResult.IsRegisterFinished Then
@@ -222,7 +222,7 @@ Partial Public Class UCProcedureSelector
             ' Registration that did not finish opens the older procedure form only when the
             ' registrar asks for it.
             If registerResult.IsUseOldForm Then
-                Dim frmDeptor = New ManagerProcedureForm(AmaState.CurrentManagerId, Guid.Empty, Guid.Empty)
+                Dim frmDeptor = New ManagerProcedureForm(WorkspaceState.CurrentManagerId, Guid.Empty, Guid.Empty)
                 frmDeptor.ShowDialog(AMABaseController.Instance.View)
             End If
         End If
@@ -616,7 +616,7 @@ Partial Public Class UCProcedureSelector
         Dim personDeclension As IDecliner(Of Declension(Of String)) = DeclinerFactory.CreateForString(DeclensionDAOFactory.CreateForPerson(DB.g_Connection))
 
         ' Throws if the current manager id has no manager row.
-        Dim _manager As ManagerDS.ManagerRow = BO.ManagerBO.GetById(AmaState.CurrentManagerId).Manager(0)
+        Dim _manager As ManagerDS.ManagerRow = BO.ManagerBO.GetById(WorkspaceState.CurrentManagerId).Manager(0)
         Dim _licenseId As String = Nothing
         ' Nothing means there is no current license, and an empty string means a license without
         ' an id. Both reach the tab as they are.
@@ -659,7 +659,7 @@ Partial Public Class UCProcedureSelector
         Dim bridge As IRetpManUiBridge = New RetpManUiBridge()
 
         ' Получение информации об управляющем
-        Dim manager As ManagerDS.ManagerRow = BO.ManagerBO.GetById(AmaState.CurrentManagerId).Manager(0)
+        Dim manager As ManagerDS.ManagerRow = BO.ManagerBO.GetById(WorkspaceState.CurrentManagerId).Manager(0)
 
         ' Получение лицензии
         Dim licenseId As String = Nothing

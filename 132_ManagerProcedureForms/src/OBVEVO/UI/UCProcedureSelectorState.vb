@@ -68,7 +68,7 @@ Public Class UCProcedureSelectorState
             ' trial-manager check can disable the button.
             Try
                 If OBVEVO.Common.Common.g_IsProPlus Then
-                    IsAccessibleCommand = Global.GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(ManagerProcedureForms.AmaState.CurrentManager, Global.GARTARO.Common.CS.AppCommands.ManagerProcedure.Create)
+                    IsAccessibleCommand = Global.GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, Global.GARTARO.Common.CS.AppCommands.ManagerProcedure.Create)
                 End If
             Catch ex As Exception
                 _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
@@ -102,7 +102,7 @@ Public Class UCProcedureSelectorState
         End Get
     End Property
 
-    Private ReadOnly Property AMAState As ManagerProcedureForms.AmaState
+    Private ReadOnly Property AMAState As CreditorClaims.WorkspaceState
         Get
             Return DirectCast(AMABaseController.Instance, ManagerProcedureForms.MainController).AMAState
         End Get
@@ -163,15 +163,15 @@ Public Class UCProcedureSelectorState
                 managerProcedureTable = BO.ViewManagerProcedureListBO.GetManagerProcedureList(connection, Settings.Instance.AManagerProcedureShowClosed)
 
                 Dim userPermissionController As New Global.GARTARO.Data.CS.UserPermission.UserPermissionController(connection)
-                Dim availableProjects As List(Of Global.GARTARO.Domain.ProjectGroup) = userPermissionController.GetAvailableProjectGroup(ManagerProcedureForms.AmaState.CurrentManager, MIN_ACCESS_LEVEL)
+                Dim availableProjects As List(Of Global.GARTARO.Domain.ProjectGroup) = userPermissionController.GetAvailableProjectGroup(CreditorClaims.WorkspaceState.CurrentUser, MIN_ACCESS_LEVEL)
                 allowedProcedures = userPermissionController.GetAvailableProceduresIdByProjectGroupList(availableProjects).ToHashSet()
             Else
-                managerProcedureTable = BO.ViewManagerProcedureListBO.GetManagerProcedureListByManager(connection, Settings.Instance.AManagerProcedureShowClosed, ManagerProcedureForms.AmaState.CurrentManagerId)
+                managerProcedureTable = BO.ViewManagerProcedureListBO.GetManagerProcedureListByManager(connection, Settings.Instance.AManagerProcedureShowClosed, CreditorClaims.WorkspaceState.CurrentManagerId)
             End If
 
             For Each managerProcedureRow As viewManagerProcedureListDS.ViewManagerProcedureListRow In managerProcedureTable.ViewManagerProcedureList
                 ' The second argument marks the row matching the procedure currently held in
-                ' AmaState.
+                ' WorkspaceState.
                 Dim item As New ProcedureItem(managerProcedureRow, managerProcedureRow.manproc_id = AMAState.ManProcId)
 
                 ' In ProPlus mode rows outside the allowed set are dropped. Otherwise the query is
@@ -245,7 +245,7 @@ Public Class UCProcedureSelectorState
 
             If (_allProcedures.Any()) Then
 
-                ' When AmaState has no procedure yet, the first listed one is picked and selected
+                ' When WorkspaceState has no procedure yet, the first listed one is picked and selected
                 ' in the controller. If its record is missing, the controller selection is cleared
                 ' with empty ids.
                 If AMAState.ManProcId = Guid.Empty Then
@@ -261,7 +261,7 @@ Public Class UCProcedureSelectorState
                         ctrl.SelectManagerProcedure(proc.manager_id, proc.deptor_id, proc.procedure_id, connection)
                     End If
                 Else
-                    ' Otherwise the procedure AmaState already holds is kept. This gives Nothing
+                    ' Otherwise the procedure WorkspaceState already holds is kept. This gives Nothing
                     ' when it is not in the list.
                     _currentProcedure = _allProcedures.FirstOrDefault(Function(m) m.Id = AMAState.ManProcId)
                 End If

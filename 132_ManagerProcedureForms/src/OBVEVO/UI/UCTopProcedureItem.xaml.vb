@@ -14,7 +14,7 @@ Partial Public Class UCTopProcedureItem
 
     Private Sub Button_Click(sender As Object, e As RoutedEventArgs)
         Dim manager_id As Guid = Guid.Empty
-        manager_id = AmaState.CurrentManagerId
+        manager_id = WorkspaceState.CurrentManagerId
 
         RegisterNewProcedure(manager_id)
         e.Handled = True
@@ -34,10 +34,10 @@ Partial Public Class UCTopProcedureItem
 
         'Если Manager.Id не указан получим его у текущего управляющего
         If (managerId = Guid.Empty) Then
-            If (AmaState.CurrentManager.ManagerId <> Guid.Empty) Then managerId = AmaState.CurrentManager.ManagerId
+            If (WorkspaceState.CurrentUser.ManagerId <> Guid.Empty) Then managerId = WorkspaceState.CurrentUser.ManagerId
         End If
 
-        Dim proProcessor As New ProcedureRegistrar(managerId, AmaState.CurrentManager.Id)
+        Dim proProcessor As New ProcedureRegistrar(managerId, WorkspaceState.CurrentUser.Id)
         Dim tempRec As Global.GARTARO.Data.CS.ProcedureRegister.Model.TempRecordsContainer = proProcessor.RunRegistration()
 
         ' The list is refreshed before the new rows are read and before the switch below selects
@@ -103,7 +103,7 @@ Partial Public Class UCTopProcedureItem
             ' When the wizard hands over to the old form, the property form opens for the current
             ' manager with two empty ids.
             If tempRec.IsUseOldForm Then
-                Dim prop As New ManagerProcedureForm(AmaState.CurrentManagerId, Guid.Empty, Guid.Empty)
+                Dim prop As New ManagerProcedureForm(WorkspaceState.CurrentManagerId, Guid.Empty, Guid.Empty)
                 prop.ShowDialog(DirectCast(AMABaseController.Instance.View, System.Windows.Forms.IWin32Window))
             End If
         End If

@@ -7,7 +7,7 @@ Imports ManagerProcedureForms
 Namespace OBVEVO.UI
 Class updateDataFromGalteNor
 
-    Private ReadOnly Property CurrentState() As AmaState
+    Private ReadOnly Property CurrentState() As WorkspaceState
         Get
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get

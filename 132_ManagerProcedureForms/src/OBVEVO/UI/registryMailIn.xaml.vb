@@ -33,7 +33,7 @@ Public Class registryMailIn
         End Set
     End Property
 
-    Private ReadOnly Property ControllerState() As AmaState
+    Private ReadOnly Property ControllerState() As WorkspaceState
         Get
             Return DirectCast(AMABaseController.Instance, MainController).AMAState
         End Get
@@ -106,8 +106,8 @@ Public Class registryMailIn
                 If currentItem IsNot Nothing Then
                     ' Stays Guid.Empty when no current manager is set.
                     Dim contactId As Guid = Guid.Empty
-                    If ControllerState IsNot Nothing AndAlso AmaState.CurrentManager IsNot Nothing Then
-                        contactId = AmaState.CurrentManager.Id
+                    If ControllerState IsNot Nothing AndAlso WorkspaceState.CurrentUser IsNot Nothing Then
+                        contactId = WorkspaceState.CurrentUser.Id
                     End If
 
                     Dim controller = DirectCast(AMABaseController.Instance, MainController)
@@ -119,7 +119,7 @@ Public Class registryMailIn
                         Case REGISTRY_KOMMERSANT
                             ' With g_IsProPlus the person id is empty. Otherwise it is the current
                             ' manager id.
-                            Dim personId As Guid = If(g_IsProPlus, Guid.Empty, AmaState.CurrentManagerId)
+                            Dim personId As Guid = If(g_IsProPlus, Guid.Empty, WorkspaceState.CurrentManagerId)
                             RegisterKommersantController.OpenForm(contactId, personId, ControllerState.MainForm)
                             controller.DoSendStatisticToDatamart(DMStatisticSections.RegistryKommersantIn, Nothing)
                         ' All four outcome commands share one statistics section.

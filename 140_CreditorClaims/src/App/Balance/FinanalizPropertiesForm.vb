@@ -498,7 +498,7 @@ Public Class FinanalizPropertiesForm
 
         Generate(New FAGeneratorNG(_manProcId, _managerId, _procedureId, _debtorId, FinanalizID), Settings.FINANALIZ_CODE_2)
 
-        CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.FMSOU, Nothing)
+        CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.FMSOU, Nothing)
 
     End Sub
 

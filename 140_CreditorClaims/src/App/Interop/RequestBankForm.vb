@@ -25,7 +25,7 @@ Public Class RequestBankForm
 
     Private ReadOnly Property AMAState As CreditorClaims.WorkspaceState
         Get
-            Return CType(OBVEVO.UIBase.AMABaseController.Instance, CreditorClaims.IAmaController).AMAState
+            Return CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController).AMAState
         End Get
     End Property
 
@@ -198,7 +198,7 @@ Public Class RequestBankForm
 
         OBVEVO.Reports.BO.ComBO.PrintHtmlWordDocument(htmlPath, Nothing, False, Nothing)
 
-        With CType(OBVEVO.UIBase.AMABaseController.Instance, CreditorClaims.IAmaController)
+        With CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController)
             ' Value 1 counts as information plus closure. Any other value counts as information
             ' only, the same rule the constructor uses for the title.
             If _operationType = 1 Then
@@ -318,7 +318,7 @@ Public Class RequestBankForm
             AddHandler progressForm.FormClosing, _formClosingHandler
 
             BWorker.RunWorkerAsync(content)
-            With CType(OBVEVO.UIBase.AMABaseController.Instance, CreditorClaims.IAmaController)
+            With CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController)
                 If _operationType = 1 Then
                     .DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.Generate_requests_to_bank_and_close_accounts, Nothing)
                 Else
@@ -724,7 +724,7 @@ Public Class RequestBankForm
     End Sub
 
     Private Sub SendStatistic()
-        With CType(OBVEVO.UIBase.AMABaseController.Instance, CreditorClaims.IAmaController)
+        With CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController)
             .DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.Generation_of_05_17_05_18_forms_for_competition_creditors, Nothing)
         End With
     End Sub
@@ -974,7 +974,7 @@ Public Class RequestBankForm
     End Function
 
     Public Sub OnAddManagerSign()
-        Dim controller As CreditorClaims.IAmaController = CType(OBVEVO.UIBase.AMABaseController.Instance, CreditorClaims.IAmaController)
+        Dim controller As ManagerProcedureForms.MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController)
         With controller
             .DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.Adding_signature, Nothing)
         End With

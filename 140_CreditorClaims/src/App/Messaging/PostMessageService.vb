@@ -29,13 +29,13 @@ Public Class PostMessageService
             Return _manProcRow
         End Get
     End Property
-    Dim _controller As IAmaController
-    Private ReadOnly Property GetController As IAmaController
+    Dim _controller As MainController
+    Private ReadOnly Property GetController As MainController
         Get
             ' The controller instance is captured on first use. A later change to
             ' AMABaseController.Instance is not seen here.
             If _controller Is Nothing Then
-                _controller = CType(AMABaseController.Instance, IAmaController)
+                _controller = CType(AMABaseController.Instance, MainController)
             End If
             Return _controller
         End Get
@@ -66,7 +66,7 @@ Public Class PostMessageService
             ' id is kept until the setter replaces it, and setting Guid.Empty makes the next read
             ' take it from the state again.
             If _manProcId = Guid.Empty Then
-                Dim controller = CType(AMABaseController.Instance, IAmaController)
+                Dim controller = CType(AMABaseController.Instance, MainController)
                 _manProcId = controller.AMAState.ManProcId
             End If
             Return _manProcId

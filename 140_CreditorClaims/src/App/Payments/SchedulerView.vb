@@ -53,7 +53,7 @@ Namespace App.Payments
 
         Private ReadOnly Property AMAState As WorkspaceState
             Get
-                Return CType(AMABaseController.Instance, IAmaController).AMAState
+                Return CType(AMABaseController.Instance, MainController).AMAState
             End Get
         End Property
 
@@ -148,7 +148,7 @@ Namespace App.Payments
         ''' </summary>
         ''' <returns></returns>
         Public Function GetProcedures() As String Implements ISchedullerExternal.GetProcedures
-            Dim selectedManProc = CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId
+            Dim selectedManProc = CType(AMABaseController.Instance, MainController).AMAState.ManProcId
             Dim avMpList As List(Of Guid) = Nothing
             If Common.g_IsEnterprise Then
                 Dim userPermController As New GARTARO.Data.CS.UserPermission.UserPermissionController(DB.g_Connection)
@@ -270,7 +270,7 @@ Namespace App.Payments
                 Try
                     Dim ga = New GoogleAnalytics()
                     ga.SendAction(c_GoogleAnalyticsAppointments, "Click", c_GoogleAnalyticsCategoryAttachNew)
-                    CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerAttachGoogleCalendar, Nothing)
+                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerAttachGoogleCalendar, Nothing)
                 Catch ex As Exception
                     _log.ErrorFormat("Ошибка при синхронизации GA: {0}", ex)
                 End Try
@@ -472,7 +472,7 @@ Namespace App.Payments
                 AppointmentBO.UpdateAppointment(appointment)
 
                 ' The statistic is sent only after every save above has succeeded.
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerTaskUpdatePeriodSaved, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerTaskUpdatePeriodSaved, Nothing)
 
             Catch ex As Exception
                 Throw New BOException("Ошибка при обновлении данных по мероприятию", ex)
@@ -545,7 +545,7 @@ Namespace App.Payments
                                                     .Address = creator.Address
                                                 }, Nothing)
 
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerTaskCreateSaveClick, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerTaskCreateSaveClick, Nothing)
 
             Catch ex As Exception
                 Throw New BOException("Ошибка при обновлении данных по мероприятию", ex)
@@ -633,7 +633,7 @@ Namespace App.Payments
 
         Public Sub OpenKadArbitrUrl(caseNumber As String) Implements ISchedullerExternal.OpenKadArbitrUrl
             ' The statistic is sent before the page is opened, even if opening fails.
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.KadArbitrOpenedFromTaskForm, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.KadArbitrOpenedFromTaskForm, Nothing)
 
             ' Trailing slashes are trimmed so the join cannot produce "//Card". The case number is
             ' escaped, so "A40-1/20" becomes "A40-1%2F20".
@@ -728,7 +728,7 @@ Namespace App.Payments
                     ExportAppointments.GenerateCSV(AMAState.MainForm, exportRows, fileName, folder, startDate, endDate)
                 End If
 
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ActionCommunication, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ActionCommunication, Nothing)
             Catch ex As Exception
                 Throw New Exception("Ошибка при экспорте процедуры", ex)
             End Try
@@ -970,7 +970,7 @@ Namespace App.Payments
         ''' </summary>
         Public Function ShowUserList() As Boolean Implements ISchedullerExternal.ShowUserList
             Try
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerAssigneeListClick, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerAssigneeListClick, Nothing)
                 Controller.DoCommand(GARTARO.Common.CS.AppCommands.User.ShowAll)
 
             Catch ex As Exception
@@ -982,23 +982,23 @@ Namespace App.Payments
         End Function
 
         Public Sub OnChangeDescriptionMode() Implements ISchedullerExternal.OnChangeDescriptionMode
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerToggleDescription, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerToggleDescription, Nothing)
         End Sub
 
         Public Sub OnChangeAssignee() Implements ISchedullerExternal.OnChangeAssignee
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerChangeAssignee, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerChangeAssignee, Nothing)
         End Sub
 
         Public Sub OnChangeTaskStatus() Implements ISchedullerExternal.OnChangeTaskStatus
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerChangeTaskStatus, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerChangeTaskStatus, Nothing)
         End Sub
 
         Public Sub OnAcceptSendToGoogleCalendar() Implements ISchedullerExternal.OnAcceptSendToGoogleCalendar
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerToggleSendToGoogleCalendar, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerToggleSendToGoogleCalendar, Nothing)
         End Sub
 
         Public Sub OnSelectHistoryTab() Implements ISchedullerExternal.OnSelectHistoryTab
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerHistoryTabClick, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SchedullerHistoryTabClick, Nothing)
         End Sub
 
         Public Function DescribeDeletedAppointment(appointmentRow As AppointmentDS.AppointmentsRow, currentUser As User) As String

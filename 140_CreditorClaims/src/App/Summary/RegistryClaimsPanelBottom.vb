@@ -128,8 +128,8 @@ Partial Class RegistryClaimsPanelBottom
 
     Private Shared Sub SendStatistic()
         ' DirectCast throws InvalidCastException if the controller instance does not implement
-        ' IAmaController.
-        DirectCast(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DMAMAStat330UC, Nothing)
+        ' MainController.
+        DirectCast(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DMAMAStat330UC, Nothing)
     End Sub
 
 End Class

@@ -160,8 +160,8 @@ Partial Friend Class SumView
 
    Private Shared Sub SendStatistic()
        ' CType throws InvalidCastException if the controller instance does not implement
-       ' IAmaController.
-       CType(OBVEVO.UIBase.AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DMSS_VIEWSUM_COPY, Nothing)
+       ' MainController.
+       CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DMSS_VIEWSUM_COPY, Nothing)
    End Sub
 
 #End Region

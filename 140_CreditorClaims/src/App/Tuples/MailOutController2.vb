@@ -429,7 +429,7 @@ Public Class MailOutController2
         End Try
         GenerateInventoryReport(AMAState)
         ' The statistic is sent only after the inventory has been generated.
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.DM_STAT_REPORT_FORM_107_PRINT, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DM_STAT_REPORT_FORM_107_PRINT, Nothing)
     End Sub
 
     Protected Overrides Sub DoAddComment()
@@ -484,7 +484,7 @@ Public Class MailOutController2
         If isRouteCommentExists Then
             Dim message As String = MessageOfExistsRouteComment(listRows.Where(Function(mailRow) Not String.IsNullOrEmpty(mailRow.russian_post_comment)).ToList())
 
-            Dim maxWidth As Integer = FormCustomDialog.GetMaxWidth(CType(AMABaseController.Instance, IAmaController).AMAState.MainForm, 150)
+            Dim maxWidth As Integer = FormCustomDialog.GetMaxWidth(CType(AMABaseController.Instance, MainController).AMAState.MainForm, 150)
             Dim dialog As FormCustomDialog = New FormCustomDialog(Application.ProductName, message, "Да, заменить", "Нет, добавить к существующему", SystemIcons.Question, maxWidth, 0, False, True)
             dialog.ShowDialog(state.MainForm)
 
@@ -987,7 +987,7 @@ Public Class MailOutController2
             Return
         End If
 
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.DM_STAT_MAILOUT_EXPORT_EXCEL, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DM_STAT_MAILOUT_EXPORT_EXCEL, Nothing)
         Dim mailExcel = New MailExcelTable(WorkspaceState.CurrentManagerId, exportForm.exportExcelModel)
 
         Dim excelController = New ExportExcelController(AMAState.MainForm, mailExcel)

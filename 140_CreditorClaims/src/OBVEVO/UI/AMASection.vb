@@ -130,11 +130,11 @@ Namespace OBVEVO.UI
 		End Property
 
 		''' <summary>
-		''' The controller must implement IAmaController; otherwise the cast throws.
+		''' The controller must implement MainController; otherwise the cast throws.
 		''' </summary>
 		Protected ReadOnly Property AMAState() As WorkspaceState
 			Get
-				Return CType(AMABaseController.Instance, IAmaController).AMAState
+				Return CType(AMABaseController.Instance, MainController).AMAState
 			End Get
 		End Property
 
@@ -258,7 +258,7 @@ Namespace OBVEVO.UI
 
 		Protected ReadOnly Property AMAState() As WorkspaceState
 			Get
-				Return CType(AMABaseController.Instance, IAmaController).AMAState
+				Return CType(AMABaseController.Instance, MainController).AMAState
 			End Get
 		End Property
 
@@ -331,7 +331,7 @@ Namespace OBVEVO.UI
 
 		Protected ReadOnly Property AMAState() As WorkspaceState
 			Get
-				Return CType(AMABaseController.Instance, IAmaController).AMAState
+				Return CType(AMABaseController.Instance, MainController).AMAState
 			End Get
 		End Property
 

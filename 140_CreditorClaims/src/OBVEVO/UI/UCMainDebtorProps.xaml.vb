@@ -17,7 +17,7 @@ Partial Public Class UCMainDebtorProps
 
     Private Sub BtnDebtorProps_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         ' Sent before the dialog opens, so every click is counted, even a cancelled one.
-        CType(UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart( _
+        CType(UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart( _
             Global.Interop.Datamart.DMStatisticSections.DMSS_DebtorProps, Nothing)
 
         Dim eDebtorProps As New DebtorForm(AMAState.ManProcId)
@@ -31,13 +31,13 @@ Partial Public Class UCMainDebtorProps
     Private Sub RefreshControls(ByVal dialog As DebtorForm)
         ' Only OK refreshes the procedure list. Closing any other way leaves the list as it is.
         If dialog.DialogResult = System.Windows.Forms.DialogResult.OK Then
-            CType(UIBase.AMABaseController.Instance, IAmaController).DoCommand("RefreshProcedureList")
+            CType(UIBase.AMABaseController.Instance, MainController).DoCommand("RefreshProcedureList")
         End If
     End Sub
 
     Private ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(UIBase.AMABaseController.Instance, IAmaController).AMAState
+            Return CType(UIBase.AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 

@@ -17,7 +17,7 @@ Partial Public Class UCMainProcedureProps
         Dim eManProcId As Guid = AMAState.ManProcId
         ' With no procedure selected, the button does nothing, and no statistics are sent.
         If eManProcId <> Guid.Empty Then
-            CType(UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart( _
+            CType(UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart( _
                 Global.Interop.Datamart.DMStatisticSections.DMSS_CusotdyInfo, Nothing)
             Dim eCustody As New ManagerProcedureForm(eManProcId, Nothing)
             eCustody.ShowDialog(AMAState.MainForm)
@@ -28,7 +28,7 @@ Partial Public Class UCMainProcedureProps
     End Sub
 
     Private Sub RefreshControls(ByVal dialog As ManagerProcedureForm)
-        Dim Controller As IAmaController = CType(UIBase.AMABaseController.Instance, IAmaController)
+        Dim Controller As MainController = CType(UIBase.AMABaseController.Instance, MainController)
         Dim eManProcId As Guid = Controller.AMAState.ManProcId
         ' A debtor change or a deletion refreshes the list even when the dialog was not closed
         ' with OK.
@@ -57,7 +57,7 @@ Partial Public Class UCMainProcedureProps
 
     Private ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(UIBase.AMABaseController.Instance, IAmaController).AMAState
+            Return CType(UIBase.AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 

@@ -71,9 +71,9 @@ Namespace OBVEVO.UI
             UpdateManager.GetInstance().ApplyNotifier(Me)
         End Sub
 
-        Private ReadOnly Property Controller As IAmaController
+        Private ReadOnly Property Controller As MainController
             Get
-                Return CType(AMABaseController.Instance, IAmaController)
+                Return CType(AMABaseController.Instance, MainController)
             End Get
         End Property
 

@@ -55,7 +55,7 @@ Public Class UCOfflineMenuState
 		End Get
 	End Property
 
-	Public ReadOnly Property Controller As CreditorClaims.IAmaController
+	Public ReadOnly Property Controller As ManagerProcedureForms.MainController
 		Get
 			Return AMABaseController.Instance
 		End Get

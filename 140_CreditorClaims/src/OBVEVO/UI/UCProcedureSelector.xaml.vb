@@ -126,8 +126,8 @@ Partial Public Class UCProcedureSelector
         ' Row 0 of both lookups is read directly, so both the debtor and the procedure must exist
         ' once registration finishes.
         If result.IsRegisterFinished Then
-            CType(AMABaseController.Instance, IAmaController).OnProcedureRegistered()
-            CType(AMABaseController.Instance, IAmaController).DoCommand("RefreshProcedureList")
+            CType(AMABaseController.Instance, MainController).OnProcedureRegistered()
+            CType(AMABaseController.Instance, MainController).DoCommand("RefreshProcedureList")
             Dim debtorData As DeptorDS = BO.DeptorBO.GetById(result.DebtorId)
             Dim manProcDS As ManagerProcedureDS = BO.ManagerProcedureBO.GetByManProcId(result.ManProcId)
             Dim frmAfterNewProcedure As ProcedureFinishForm = New ProcedureFinishForm(debtorData.Deptor(0).name, manProcDS.ManagerProcedure(0).procedure_id)
@@ -135,7 +135,7 @@ Partial Public Class UCProcedureSelector
             ' Either way, the new procedure becomes current. On OK this happens before the chosen
             ' follow-up runs.
             If frmAfterNewProcedure.DialogResult = DialogResult.OK Then
-                CType(AMABaseController.Instance, IAmaController).DoGoToProcedure(manProcDS.ManagerProcedure(0).manproc_id)
+                CType(AMABaseController.Instance, MainController).DoGoToProcedure(manProcDS.ManagerProcedure(0).manproc_id)
                 Select Case frmAfterNewProcedure.ResultAction
                     Case "ShowDebtorProperty"
                         Dim dl As New DebtorForm(manProcDS.ManagerProcedure(0).manproc_id)
@@ -186,11 +186,11 @@ Partial Public Class UCProcedureSelector
                         Dim currentManagerProcedure As New ManagerProcedureForm(manProcDS.ManagerProcedure(0).manproc_id, Nothing)
                         currentManagerProcedure.ShowDialog(AMABaseController.Instance.View)
                     Case "PrepareFedresursMessage"
-                        CType(AMABaseController.Instance, IAmaController).FinishProcedureRegister("Завершение регистрации процедуры", Nothing)
-                        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(77, Nothing)
+                        CType(AMABaseController.Instance, MainController).FinishProcedureRegister("Завершение регистрации процедуры", Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(77, Nothing)
                 End Select
             Else
-                CType(AMABaseController.Instance, IAmaController).DoGoToProcedure(manProcDS.ManagerProcedure(0).manproc_id)
+                CType(AMABaseController.Instance, MainController).DoGoToProcedure(manProcDS.ManagerProcedure(0).manproc_id)
             End If
         Else
             If result.IsUseOldForm Then
@@ -200,7 +200,7 @@ Partial Public Class UCProcedureSelector
         End If
         ' Runs on every path, including cancel and the old form, so a finished registration
         ' refreshes the list twice.
-        CType(AMABaseController.Instance, IAmaController).DoCommand("RefreshProcedureList")
+        CType(AMABaseController.Instance, MainController).DoCommand("RefreshProcedureList")
     End Sub
 
     ''' <summary>
@@ -208,7 +208,7 @@ Partial Public Class UCProcedureSelector
     ''' number. Numbers with no matching row are skipped.
     ''' </summary>
     Private Sub SelectMailOut(ByVal mailNumbers As Object())
-        Dim gridView = CType(AMABaseController.Instance, IAmaController).AMAState.ContentView.ContentViewState.GridControl.Grid
+        Dim gridView = CType(AMABaseController.Instance, MainController).AMAState.ContentView.ContentViewState.GridControl.Grid
 
         gridView.SelectedRows.Clear()
 
@@ -238,7 +238,7 @@ Partial Public Class UCProcedureSelector
     End Sub
 
     Private Sub Print_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim controller = CType(AMABaseController.Instance, IAmaController)
+        Dim controller = CType(AMABaseController.Instance, MainController)
         ReportBO.PrintManagerProcedureList(controller.AMAState.MainForm.ProceduresList)
         Analytics.GoogleAnalytics.Instance.SendAction("Процедура", "Печать списка процедур", "Таблица Excel")
         controller.DoSendStatisticToDatamart(98, Nothing)
@@ -412,7 +412,7 @@ Partial Public Class UCProcedureSelector
                         ' the menu open.
                         If proc IsNot Nothing AndAlso Not proc.IsCurrent Then
 
-                            Dim controller = CType(AMABaseController.Instance, IAmaController)
+                            Dim controller = CType(AMABaseController.Instance, MainController)
                             Dim manprocDs = BO.ManagerProcedureBO.GetByManProcId(proc.Id)
 
                             If manprocDs.ManagerProcedure.Count > 0 Then
@@ -448,7 +448,7 @@ Partial Public Class UCProcedureSelector
     End Sub
 
     Private Sub btnOpenMonitoringProcedures_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        Dim baseController = TryCast(AMABaseController.Instance, IAmaController)
+        Dim baseController = TryCast(AMABaseController.Instance, MainController)
         ' The statistic is sent before the dialog opens, whatever the user then does.
         If baseController IsNot Nothing Then baseController.DoSendStatisticToDatamart(370, Nothing)
 
@@ -473,7 +473,7 @@ Partial Public Class UCProcedureSelector
         Dim indexPath = New Uri(IO.Path.Combine(PathHelper.FormsPath, "monitoring_procedures.index.html")).ToString()
         Using form As New FormMonitoringProcedures(controller, indexPath)
 
-            form.ShowDialog(TryCast(AMABaseController.Instance, IAmaController)?.AMAState.MainForm)
+            form.ShowDialog(TryCast(AMABaseController.Instance, MainController)?.AMAState.MainForm)
         End Using
         ' After the dialog closes, the procedure picked in the list tab becomes current, if one
         ' was picked.

@@ -81,7 +81,7 @@ Public Class UCProcedureSelectorState
     End Property
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
     Public ReadOnly Property IsMonitoringProceduresVisible() As Boolean
@@ -235,7 +235,7 @@ Public Class UCProcedureSelectorState
                     ' gets empty ids.
                     If AMAState.ManProcId = Guid.Empty Then
                         _currentProcedure = _allProcedures.First()
-                        Dim controller = CType(AMABaseController.Instance, IAmaController)
+                        Dim controller = CType(AMABaseController.Instance, MainController)
                         Dim manProcDS = ManagerProcedureBO.GetByManProcId(_currentProcedure.Id)
                         If manProcDS.ManagerProcedure.Count = 0 Then
                             controller.NewManagerProcedure(Guid.Empty, Guid.Empty, Guid.Empty)
@@ -254,7 +254,7 @@ Public Class UCProcedureSelectorState
                 ' procedure" panel is shown.
                 If _currentProcedure Is Nothing Then
                     _currentProcedure = New SelectProcedureItem()
-                    CType(AMABaseController.Instance, IAmaController).NewManagerProcedure(Guid.Empty, Guid.Empty, Guid.Empty)
+                    CType(AMABaseController.Instance, MainController).NewManagerProcedure(Guid.Empty, Guid.Empty, Guid.Empty)
                 End If
             End If
         End If

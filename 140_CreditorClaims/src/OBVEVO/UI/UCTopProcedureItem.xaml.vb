@@ -33,9 +33,9 @@ Public Class UCTopProcedureItem
         Dim regWiz = New ProcedureRegistrar(managerId, WorkspaceState.CurrentUser.Id)
         Dim result = regWiz.RunRegistration()
         If result.IsRegisterFinished Then
-            CType(AMABaseController.Instance, IAmaController).Save()
+            CType(AMABaseController.Instance, MainController).Save()
             'обновляем
-            CType(AMABaseController.Instance, IAmaController).DoCommand("RefreshProcedureList")
+            CType(AMABaseController.Instance, MainController).DoCommand("RefreshProcedureList")
 
             Dim newDeptor = DeptorBO.GetById(result.DebtorId)
             Dim newManProc = ManagerProcedureBO.GetByManProcId(result.ManProcId)
@@ -46,10 +46,10 @@ Public Class UCTopProcedureItem
             ' The new procedure is selected whatever the dialog result; the chosen follow-up
             ' action runs only on OK.
             If (frmShowDetailInfoProcedureRegister.DialogResult <> DialogResult.OK) Then
-                CType(AMABaseController.Instance, IAmaController).SelectManagerProcedure(newManProc.ManagerProcedure(0).manproc_id)
+                CType(AMABaseController.Instance, MainController).SelectManagerProcedure(newManProc.ManagerProcedure(0).manproc_id)
 
             Else
-                CType(AMABaseController.Instance, IAmaController).SelectManagerProcedure(newManProc.ManagerProcedure(0).manproc_id)
+                CType(AMABaseController.Instance, MainController).SelectManagerProcedure(newManProc.ManagerProcedure(0).manproc_id)
                 Select Case frmShowDetailInfoProcedureRegister.ResultAction
                     Case "ShowDebtorProperty"
                         Dim formOI As New DebtorForm(newManProc.ManagerProcedure(0).manproc_id)
@@ -78,7 +78,7 @@ Public Class UCTopProcedureItem
                         procPropertyForm.ShowDialog(AMABaseController.Instance.View)
 
                     Case "PrepareFedresursMessage"
-                        Dim amaController = CType(AMABaseController.Instance, IAmaController)
+                        Dim amaController = CType(AMABaseController.Instance, MainController)
                         amaController.PrepareFedresursMessage("Завершение регистрации процедуры", Nothing)
                         amaController.DoSendStatisticToDatamart(CType(77, Global.Interop.Datamart.DMStatisticSections), Nothing)
                 End Select
@@ -94,10 +94,10 @@ Public Class UCTopProcedureItem
         End If
 
         ' The list is refreshed on every path, including cancellation.
-        CType(AMABaseController.Instance, IAmaController).DoCommand("RefreshProcedureList")
+        CType(AMABaseController.Instance, MainController).DoCommand("RefreshProcedureList")
     End Sub
     Private Sub SelectMailOut(mailNumbers As Object())
-        Dim grid = CType(AMABaseController.Instance, IAmaController).AMAState.ContentView.ContentViewState.GridControl.Grid
+        Dim grid = CType(AMABaseController.Instance, MainController).AMAState.ContentView.ContentViewState.GridControl.Grid
         ' Any previous selection is replaced, and numbers with no matching row are skipped.
         grid.SelectedRows.Clear()
 

@@ -50,12 +50,12 @@ Public Class UCUserMenu
 
     ''' <summary>
     ''' The singleton is cast on every access. Inside the enable lambdas this happens when an item
-    ''' is checked, not when the list is built. If the instance does not implement IAmaController,
+    ''' is checked, not when the list is built. If the instance does not implement MainController,
     ''' CType throws InvalidCastException at that point.
     ''' </summary>
-    Private ReadOnly Property Controller() As IAmaController
+    Private ReadOnly Property Controller() As MainController
         Get
-            Return CType(AMABaseController.Instance, IAmaController)
+            Return CType(AMABaseController.Instance, MainController)
         End Get
     End Property
 

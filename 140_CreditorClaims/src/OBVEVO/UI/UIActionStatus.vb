@@ -20,7 +20,7 @@ Public Class UIActionStatus
     End Sub
 
     Private Sub UpdateTitle()
-        _title = IIf(DirectCast(AMABaseController.Instance, CreditorClaims.IAmaController).AMAState.IsAccessMasterDB, "Статус: доступна основная база", "Статус: нет связи с основной базой")
+        _title = IIf(DirectCast(AMABaseController.Instance, ManagerProcedureForms.MainController).AMAState.IsAccessMasterDB, "Статус: доступна основная база", "Статус: нет связи с основной базой")
         MyBase.OnPropertyChanged("Title")
     End Sub
 

@@ -37,7 +37,7 @@ Partial Public Class registryMailIn
 
     Private ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -103,7 +103,7 @@ Partial Public Class registryMailIn
         ' PackID stays Guid.Empty when there is no state or no current user.
         If AMAState IsNot Nothing AndAlso AMAState.CurrentUser IsNot Nothing Then PackID = AMAState.CurrentUser.Id
 
-        Dim baseController As IAmaController = CType(AMABaseController.Instance, IAmaController)
+        Dim baseController As MainController = CType(AMABaseController.Instance, MainController)
 
         ' Commands are matched against the strings given in SetRegistryForm, so renaming one there
         ' without changing its Case here leaves that item doing nothing; a command with no Case is

@@ -36,7 +36,7 @@ Public Class UCManagerReportMenu
 
     Private ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -180,7 +180,7 @@ Public Class UCManagerReportMenu
     Private Sub ShowMassReportAU()
         ' Statistics are sent before the dialog opens, so every click is counted, even a cancelled
         ' one.
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(
             Global.Interop.Datamart.DMStatisticSections._390, Nothing)
         Dim bridge = New ReportPreviewBridge()
         ' A new controller is built on every click over the shared DB.g_Connection. Edition, user
@@ -202,7 +202,7 @@ Public Class UCManagerReportMenu
     Private Sub ShowUsageReportDS()
         ' Sent before the licence check, so attempts blocked by a read-only licence are counted
         ' too.
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(
             Global.Interop.Datamart.DMStatisticSections._164, Nothing)
         ' A read-only licence stops here after its message. A warning licence shows an alert and
         ' continues.
@@ -286,7 +286,7 @@ Public Class UCManagerReportMenu
         frm.ShowDialog(AMAState.MainForm)
     End Sub
     Private Sub DoExternalCommand(ByVal dificationId As String)
-        Dim st As IAmaController = DirectCast(AMABaseController.Instance, IAmaController)
+        Dim st As MainController = DirectCast(AMABaseController.Instance, MainController)
         Select Case dificationId
             Case "OpenManagerProps" : st.OpenManagerProps()
             Case "OpenCreditorRegistrySection" : st.OpenCreditorRegistrySection()

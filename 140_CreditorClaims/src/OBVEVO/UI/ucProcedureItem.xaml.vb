@@ -27,8 +27,8 @@ Public Class UCProcedureItem
                 ' Clicking the procedure that is already current does nothing, with no reload and
                 ' no warning.
                 If Not proc.IsCurrent Then
-                    Dim ctrl As CreditorClaims.IAmaController = Nothing
-                    ctrl = CType(AMABaseController.Instance, CreditorClaims.IAmaController)
+                    Dim ctrl As ManagerProcedureForms.MainController = Nothing
+                    ctrl = CType(AMABaseController.Instance, ManagerProcedureForms.MainController)
 
                     Dim ds As ManagerProcedureDS = Nothing
                     ds = BO.ManagerProcedureBO.GetByManProcId(proc.Id)

@@ -18,8 +18,8 @@ Public Class UCProcedureProps
         If TypeOf sender Is UCProcedureProps Then
 
             Dim context = CType(sender, UCProcedureProps).DataContext
-            Dim ctrl As CreditorClaims.IAmaController = Nothing
-            ctrl = CType(AMABaseController.Instance, CreditorClaims.IAmaController)
+            Dim ctrl As ManagerProcedureForms.MainController = Nothing
+            ctrl = CType(AMABaseController.Instance, ManagerProcedureForms.MainController)
             ' procId stays empty for any other DataContext type, so the dialog is skipped and only
             ' the analytics event is sent.
             Dim procId = Guid.Empty

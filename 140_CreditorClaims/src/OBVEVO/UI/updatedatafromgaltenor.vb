@@ -9,7 +9,7 @@ Namespace OBVEVO.UI
 Public Class updateDataFromGalteNor
     Private ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 

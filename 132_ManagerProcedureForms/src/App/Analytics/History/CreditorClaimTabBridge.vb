@@ -271,7 +271,7 @@ Namespace App.Analytics.History
             Dim mapItems = GetForMapItems(querySs, isFirst)
 
             Dim efrsbBridge = New Approvals.EfrsbMessagePoster
-            Dim dataAboutMessageEfrsbForm = DataAboutMessageEfrsbController.GetFormSettings(ManagerProcedureForms.AmaState.MaxSupportDate, Nothing)
+            Dim dataAboutMessageEfrsbForm = DataAboutMessageEfrsbController.GetFormSettings(CreditorClaims.WorkspaceState.MaxSupportDate, Nothing)
 
             ' The next-message button appears only when more than one claim is in the sequence.
             dataAboutMessageEfrsbForm.ShowGoToTheNextMessageBtn = mapItems.Count > 1
@@ -366,7 +366,7 @@ Namespace App.Analytics.History
             If Common.g_IsProPlus Then
                 Return Nothing
             End If
-            Return ManagerProcedureForms.AmaState.CurrentManagerId
+            Return CreditorClaims.WorkspaceState.CurrentManagerId
         End Function
 
         ' Открытие формы выбора кредиторов

@@ -45,7 +45,7 @@ Public Class ProcedureImportPresenter
     Private Function IsSupportActive() As Boolean Implements OBVEVO.Interop.IFormImportProcedure.IsSupportActive
         ' Only dates are compared, so support counts as active through the whole of MaxSupportDate
         ' in local time.
-        Return AmaState.MaxSupportDate.Date >= Date.Now.Date
+        Return WorkspaceState.MaxSupportDate.Date >= Date.Now.Date
     End Function
 
     ''' <summary> Отображает сообщение об ошибке при несовпадении версии импортируемой базы с текущей версией программы.</summary>

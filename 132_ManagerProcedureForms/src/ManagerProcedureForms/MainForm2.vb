@@ -1,0 +1,164 @@
+Imports System.Windows.Forms.Integration
+Imports OBVEVO.UI
+Imports OBVEVO.UIBase
+
+Namespace CreditorClaims
+    ''' <summary>
+    ''' The main window that LoginForm3 opens after the login. It is the view of MainController and
+    ''' WorkspaceState: the WPF toolbar with the main menu, procedure selector, report menu and
+    ''' messages on top, the WPF section navigation (full or narrow) on the left, the action and
+    ''' manager menus, and the content area where MainController.ShowXxxSection puts each section's
+    ''' view. Every command goes to MainController.DoCommand.
+    ''' </summary>
+    Public Class MainForm2
+        Inherits Form
+        Implements IView
+
+        Private ReadOnly _args As String()
+        Private _controller As MainController
+        Private _state As WorkspaceState
+
+        Friend WithEvents mnuMain As MenuStrip
+        Friend WithEvents mnuAction As ToolStripMenuItem
+        Friend WithEvents mnuManager As ToolStripMenuItem
+        Friend WithEvents pnlRightBottom As Panel
+        Private ReadOnly _toolbarHost As ElementHost
+        Private ReadOnly _navigationHost As ElementHost
+        Private ReadOnly _taskListHost As ElementHost
+        Private ReadOnly _navigateFull As PanelNavigateFull
+        Private ReadOnly _navigateMini As PanelNavigateMini
+        Private ReadOnly _taskList As PanelManagerTaskList
+
+        ''' <summary>The WPF toolbar: manager photo, procedure selector, report menu, messages, main menu.</summary>
+        Public ReadOnly ManagerPanel As MainToolbar
+
+        Public Sub New(ByVal args As String())
+            _args = args
+            Text = "AM Assistant"
+            WindowState = FormWindowState.Maximized
+            KeyPreview = True
+
+            mnuAction = New ToolStripMenuItem("Действия")
+            mnuManager = New ToolStripMenuItem("Управляющий")
+            mnuMain = New MenuStrip()
+            mnuMain.Items.AddRange(New ToolStripItem() {mnuManager, mnuAction})
+
+            ManagerPanel = New MainToolbar()
+            _toolbarHost = New ElementHost() With {.Dock = DockStyle.Top, .Height = 56, .Child = ManagerPanel}
+
+            _navigateFull = New PanelNavigateFull()
+            _navigateMini = New PanelNavigateMini()
+            _navigationHost = New ElementHost() With {.Dock = DockStyle.Left, .Width = 220, .Child = _navigateFull}
+
+            _taskList = New PanelManagerTaskList()
+            _taskListHost = New ElementHost() With {.Dock = DockStyle.Top, .Height = 74, .Child = _taskList}
+
+            pnlRightBottom = New Panel() With {.Dock = DockStyle.Fill}
+
+            Controls.Add(pnlRightBottom)
+            Controls.Add(_taskListHost)
+            Controls.Add(_navigationHost)
+            Controls.Add(_toolbarHost)
+            Controls.Add(mnuMain)
+            MainMenuStrip = mnuMain
+
+            ' The state must exist before the controller, whose AMAState reads View.State.
+            _state = New WorkspaceState(Me)
+            _controller = New MainController(Me)
+        End Sub
+
+#Region "IView"
+        Public Property Controller() As IController Implements IView.Controller
+            Get
+                Return _controller
+            End Get
+            Set(ByVal value As IController)
+                _controller = DirectCast(value, MainController)
+            End Set
+        End Property
+
+        Public Property State() As IState Implements IView.State
+            Get
+                Return _state
+            End Get
+            Set(ByVal value As IState)
+                _state = DirectCast(value, WorkspaceState)
+            End Set
+        End Property
+#End Region
+
+        Public ReadOnly Property AMAState() As WorkspaceState
+            Get
+                Return _state
+            End Get
+        End Property
+
+        ''' <summary>The procedures the toolbar's selector lists (for the printed procedure list).</summary>
+        Public ReadOnly Property ProceduresList() As List(Of OBVEVO.Data.viewManagerProcedureListDS.ViewManagerProcedureListRow)
+            Get
+                Return ManagerPanel.ProceduresList
+            End Get
+        End Property
+
+        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+            MyBase.OnLoad(e)
+            ManagerPanel.InitToolbar(Me, DeviceDpi / 96.0R)
+            _navigateFull.SetSections(Nothing)
+            _navigateMini.SetSections(Nothing)
+            AddHandler Resize, AddressOf ManagerPanel.MainFormResize
+            _controller.DoCommand("FillManagerProperties")
+            _controller.DoCommand("RefreshProcedureList")
+            _controller.DoCommand(WorkspaceState.DefaultSectionName)
+        End Sub
+
+        ''' <summary>
+        ''' MainController sends "ShowLeftPanel" as SetBusy(True) and "HideLeftPanel" as
+        ''' SetBusy(False): True shows the full section navigation, False the narrow one.
+        ''' </summary>
+        Public Sub SetBusy(ByVal value As Boolean)
+            _navigationHost.Child = If(value, CType(_navigateFull, System.Windows.UIElement), _navigateMini)
+            _navigationHost.Width = If(value, 220, 48)
+        End Sub
+
+        Public Sub ToggleNavigationPanel()
+            SetBusy(_navigationHost.Child IsNot _navigateFull)
+        End Sub
+
+        Public Sub RefreshToolbar()
+            ManagerPanel.Refresh()
+        End Sub
+
+        Public Sub UpdateShowPacketRequestsState()
+            ManagerPanel.Refresh()
+        End Sub
+
+        ''' <summary>Re-reads the sections for the selected procedure and the toolbar.</summary>
+        Public Sub RefreshContent()
+            _navigateFull.RefreshView(_state.ManProcId)
+            _navigateMini.RefreshView(_state.ManProcId)
+            ManagerPanel.Refresh()
+        End Sub
+
+        Public Sub ResetContent()
+            pnlRightBottom.Controls.Clear()
+            RefreshContent()
+        End Sub
+
+        Public Sub ShowManagerTaskPanel()
+            _taskListHost.Visible = True
+            _taskList.LoadTaskListView()
+        End Sub
+
+        Public Sub HideManagerTaskPanel()
+            _taskListHost.Visible = False
+        End Sub
+
+        Public Sub CollapseManagerTaskList()
+            _taskList.HideManagerTaskListControls()
+        End Sub
+
+        Public Sub ExpandTasksListPanel()
+            _taskList.Expand()
+        End Sub
+    End Class
+End Namespace
