@@ -13,7 +13,6 @@ Namespace ManagerProcedureForms
     Partial Public Class ActionEditForm
         Inherits System.Windows.Forms.Form
 
-        Private ContinueReason As System.Enum
 
         ''' <summary>
         ''' Returns the last dot-separated segment as "." plus its integer value, or "" when that

@@ -2,7 +2,6 @@ Namespace ManagerProcedureForms
     Partial Public Class ActionEditForm
         Inherits System.Windows.Forms.Form
 
-        Private ContinueReason As [Enum]
 
         Private Sub GenerateDocuments(
             documentId As System.Guid,

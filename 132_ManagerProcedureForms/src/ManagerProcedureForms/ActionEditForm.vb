@@ -168,7 +168,6 @@ Partial Public Class ActionEditForm
     ''' This starts as the placeholder caption, meaning no reason has been chosen yet.
     ''' </summary>
     Private ContinueReasonText As String = SelectLabel
-    Private ContinueReason As [Enum]
     Private SelectedMailOut As MailOutDS.MailOutRow = Nothing
     Private _hasLinkedDocs As Boolean = False
     Private _hiddenProps As List(Of InternalDS.PropsRow) = Nothing

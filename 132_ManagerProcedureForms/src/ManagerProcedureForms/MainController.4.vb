@@ -7,13 +7,12 @@ Imports OBVEVO.UIBase
 Imports GARTARO.Data.CS.UserPermission
 Imports GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
 Imports GARTARO.Common.CS
-Imports Datamart = Interop.Datamart
 Imports OBVEVO.Analytics
 
 Namespace ManagerProcedureForms
     Partial Public Class MainController
         Inherits AMABaseController
-        Implements Datamart.IDatamartSender
+        Implements Interop.Datamart.IDatamartSender
 
 #Region "Properties"
 
@@ -96,7 +95,7 @@ Namespace ManagerProcedureForms
                 form.ShowDialog(AMAState.MainForm)
                 ' Statistics are sent once the modal dialog returns, whatever its result, while
                 ' the form is still undisposed.
-                DoSendStatisticToDatamart(Datamart.DMStatisticSections.ExpressAnalysis, Nothing)
+                DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ExpressAnalysis, Nothing)
             End Using
         End Sub
 

@@ -1,6 +1,5 @@
 Imports Morpher.Models.Declension
 Imports log4net
-Imports A = OBVEVO.Data
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Domain
@@ -24,8 +23,8 @@ Partial Public Class SpouseSelectForm
 
   Private Sub Form_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
     ' Expects a debtor row for the procedure; an empty table throws here.
-    Dim debtor As A.DeptorDS.DeptorRow = A.BO.DeptorBO.GetByManprocId(_TSonDoc, Nothing).Deptor(0)
-    Dim spouses = New GARTARO.Debtor.Main.DebtorFamily.Data.DebtorFamilyDAO(A.DB.g_Connection).GetSpousesByDebtorId(debtor.deptor_id, Nothing)
+    Dim debtor As OBVEVO.Data.DeptorDS.DeptorRow = OBVEVO.Data.BO.DeptorBO.GetByManprocId(_TSonDoc, Nothing).Deptor(0)
+    Dim spouses = New GARTARO.Debtor.Main.DebtorFamily.Data.DebtorFamilyDAO(OBVEVO.Data.DB.g_Connection).GetSpousesByDebtorId(debtor.deptor_id, Nothing)
     For Each spouseModel As DebtorFamily.DebtorFamilyModel In spouses
       lstSpouseList.Items.Add(String.Format("{0} {1} {2}", spouseModel.Lastname, spouseModel.Firstname, spouseModel.Middlename).Trim())
     Next

@@ -7,7 +7,6 @@ Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Data.BO.Mail
 Imports OBVEVO.Common
-Imports Datamart = Interop.Datamart.DMStatisticSections
 Imports OBVEVO.UIBase
 Imports GARTARO.UserPermission
 Imports GARTARO.Common.CS
@@ -490,7 +489,7 @@ Public Class MailRegistryController
                         Return True
 
                     Case FormCustomDialog.CustomDialogResults.Inner
-                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Datamart.Correspondence, Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Correspondence, Nothing)
                         Return True
 
                     Case Else

@@ -22,7 +22,6 @@ Namespace CreditorClaims
 
         Private _ownerId As Guid
 
-        Private _continueReason As [Enum]
 
 #Region " Generate Report "
 

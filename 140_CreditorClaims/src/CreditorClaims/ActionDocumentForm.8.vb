@@ -26,7 +26,6 @@ Partial Public Class ActionDocumentForm
 #Region " INIT "
 
    'Формулировка
-   Private _continueReason As [Enum]
 
 #End Region
 

@@ -96,7 +96,6 @@ Partial Public Class ActionDocumentForm
     Private _continueReasonText As String = String.Empty
     Private ContinueReasonNote As String = "Выбрать…"
 
-    Private _continueReason As [Enum]
     Private _mailOutRecord As MailOutDS.MailOutRow = Nothing
 
     Private HasFilteredProps As Boolean = False

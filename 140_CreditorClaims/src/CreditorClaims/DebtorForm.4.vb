@@ -94,14 +94,6 @@ Partial Public Class DebtorForm
 
 #End Region
 
-    <DllImport("user32", EntryPoint:="EnableMenuItem")>
-    Private Shared Function EnableMenuItem(ByVal menu As IntPtr, ByVal itemID As Integer, ByVal itemInfo As Integer) As Integer
-    End Function
-
-    <DllImport("user32", EntryPoint:="GetSystemMenu")>
-    Private Shared Function GetSystemMenu(ByVal hWnd As IntPtr, ByVal revert As Boolean) As IntPtr
-    End Function
-
 #Region "Private Methods"
 
     Private Sub SelectInitialTab(tabName As String)

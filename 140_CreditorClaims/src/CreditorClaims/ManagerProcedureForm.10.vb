@@ -16,28 +16,7 @@ Partial Public Class ManagerProcedureForm
     Inherits System.Windows.Forms.Form
     Implements OBVEVO.WebForms.Interfaces.IManagerProcedureForm, OBVEVO.WebForms.Interfaces.IManagerProcedurePropsExternal
 
-    Friend WithEvents tabOther As Windows.Forms.TabPage
-    Friend WithEvents tabProps As Windows.Forms.TabControl
-    Friend WithEvents tabMeasure As Windows.Forms.TabPage
-    Friend WithEvents lblOtherInformation As Windows.Forms.Label
-    Friend WithEvents lblProjectGroupTitle As Windows.Forms.Label
-    Friend WithEvents tabPublishInfo As Windows.Forms.TabPage
-    Friend WithEvents wbAdditionalInfo As Windows.Forms.WebBrowser
-    Friend WithEvents wbPublishInfo As Windows.Forms.WebBrowser
-    Friend WithEvents wbMainInfo As Windows.Forms.WebBrowser
-    Friend WithEvents wbManProcTeam As Windows.Forms.WebBrowser
-    Friend WithEvents wbAttacedFiles As Windows.Forms.WebBrowser
 
-    Friend _measureList As OBVEVO.UIBase.UCMeasureList
-    Private Shared _log As log4net.ILog
-    Private _managerId As Guid
-    Private _procedureId As Guid
-    Private _deptorId As Guid
-    Private _manProcId As Guid
-    Private _managerProcedureData As ManagerProcedureDS
-    Private _managerProcedureRow As ManagerProcedureDS.ManagerProcedureRow
-    Private _deptorRow As DeptorDS.DeptorRow
-    Private ReadOnly _projectGroup As GARTARO.Domain.ProjectGroup
     ''' <summary>
     ''' The output has the same length and order as the input, and an empty list gives an empty
     ''' list.
@@ -56,15 +35,7 @@ Partial Public Class ManagerProcedureForm
         Return result
 
     End Function
-    Private _generalTab As ManProcGeneralTab
-    Private _publishInfoTab2 As ManProcPublishInfoTab
 
-    Private _additionalTab As ManProcAdditionalTab
-    Private _teamTab2 As ManProcTeamTab
-    Private _generalTabReady As Boolean
-    Private _additionalTabReady As Boolean
-    Private _isSubsidiaryLoaded As Boolean
-    Private _additionalTabReady2 As Boolean
     ''' <summary>
     ''' Устанавливает фокус для формы при загрузке и сменах вкладок
     ''' </summary>
@@ -428,7 +399,6 @@ Partial Public Class ManagerProcedureForm
         End Select
     End Sub
 
-    Private _backgroundWorker As BackgroundWorker
 
     ''' <summary>
     ''' The page calls this and continues. The answer arrives later through

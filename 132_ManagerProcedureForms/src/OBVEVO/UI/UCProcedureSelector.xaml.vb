@@ -285,8 +285,6 @@ Partial Public Class UCProcedureSelector
 
 #Region " Работа с клавиатурой "
 
-    Friend WithEvents _menuProcs As System.Windows.Controls.Menu
-    Friend WithEvents _menuMainItem As System.Windows.Controls.MenuItem
 
     Public Sub ToggleProceduresMenu()
         ' The menu and then its main item get focus before the submenu toggles, so key presses
