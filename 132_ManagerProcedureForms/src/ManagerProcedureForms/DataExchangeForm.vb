@@ -717,7 +717,7 @@ Namespace ManagerProcedureForms
             SendToDatamart(DMStatisticSections.OpenDataExchangeBroTabFirstTime)
         End Sub
 
-        Private Sub SendToDatamart(section As DMStatisticSections)
+        Private Sub SendToDatamart(section As Interop.Datamart.DMStatisticSections)
             Dim mainForm = TryCast(AMABaseController.Instance, MainController)
             If (mainForm IsNot Nothing) Then
                 mainForm.DoSendStatisticToDatamart(section, Nothing)

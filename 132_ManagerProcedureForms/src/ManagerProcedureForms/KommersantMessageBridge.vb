@@ -43,7 +43,7 @@ Public Class KommersantMessageBridge
     ''' DateTime.MinValue, Guid.Empty or False, so consumers must test those defaults rather than
     ''' Nothing. The case number is the one exception.
     ''' </summary>
-    Public Function GetInfoForSubmitionMessage(documentId As Guid) As SubmitionMessageInfo Implements ISubmitionMessageProvider.GetInfoForSubmitionMessage
+    Public Function GetInfoForSubmitionMessage(documentId As Guid) As GARTARO.Documents.Domain.SubmitionMessageInfo Implements ISubmitionMessageProvider.GetInfoForSubmitionMessage
 
         Dim mpdr As ManagerProcedureDS.ManagerProcedureRow = ManagerProcedureBO.GetByManProcId(documentId).ManagerProcedure.FirstOrDefault()
 

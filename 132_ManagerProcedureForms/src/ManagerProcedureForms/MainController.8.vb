@@ -166,7 +166,7 @@ Partial Public Class MainController
     ''' </summary>
     ''' <param name="section">раздел статистики</param>
     ''' <param name="transaction">транзакция, если нужно отправить статистику на сервер Datamart в рамках транзакции</param>
-    Public Sub DoSendStatisticToDatamart(section As DMStatisticSections, Optional transaction As IDbTransaction = Nothing) Implements IDatamartSender.DoSendStatisticToDatamart
+    Public Sub DoSendStatisticToDatamart(section As Interop.Datamart.DMStatisticSections, Optional transaction As IDbTransaction = Nothing) Implements IDatamartSender.DoSendStatisticToDatamart
         ' Without a selected debtor, the statistic is sent with three empty keys instead of the
         ' debtor id.
         If AMAState.DebtorID <> Guid.Empty Then
@@ -176,7 +176,7 @@ Partial Public Class MainController
         End If
     End Sub
 
-    Public Sub SendDatamartStatistic(firstKey As String, secondKey As String, thirdKey As String, section As DMStatisticSections)
+    Public Sub SendDatamartStatistic(firstKey As String, secondKey As String, thirdKey As String, section As Interop.Datamart.DMStatisticSections)
         DMStatisticSender.Instance.SendStatistic(firstKey, secondKey, thirdKey, section)
     End Sub
 

@@ -877,7 +877,7 @@ Public Class PacketRequestBridge
         Return searchSettings
     End Function
 
-    Public Sub CreateRegulationContact(organization As OrganizationInfo, contactType As String, debtor As DebtorInfo, manager As ManagerInfo, Optional sendAllowed As Boolean = True) Implements IPacketRequestBridge.CreateRegulationContact
+    Public Sub CreateRegulationContact(organization As OrganizationInfo, contactType As String, debtor As DebtorInfo, manager As OBVEVO.Domain.PacketRequest.ManagerInfo, Optional sendAllowed As Boolean = True) Implements IPacketRequestBridge.CreateRegulationContact
         _regulationContactsBO.CreateRegulationContact(New GARTARO.Data.CS.RegulationContacts.Model.RegulationContactModel With {.ShortName = organization.Title, .Address = organization.Address, .SendAllowed = sendAllowed, .UID = organization.UID, .ContactType = contactType, .INN = organization.INN},
                                                       New Interop.Mimelio.RegulationContact.Model.Debtor() With {.FullName = debtor.FullNames.Nominative, .Inn = debtor.INN, .Ogrn = debtor.OGRN, .Snils = debtor.SNILS, .Address = New Interop.Mimelio.RegulationContact.Model.Address With {.Text = debtor.JuridicalAddress.полныйАдрес}, .AddressFact = New Interop.Mimelio.RegulationContact.Model.Address With {.Text = debtor.JuridicalAddress.полныйАдрес}, .AddressPostal = New Interop.Mimelio.RegulationContact.Model.Address With {.Text = debtor.PostAddress.полныйАдрес}},
                                                       New Interop.Mimelio.RegulationContact.Model.Manager With {.Inn = manager.INN, .ManagerId = _managerId.ToString(), .ShortName = manager.ShortNames.Nominative})
@@ -1097,7 +1097,7 @@ Public Class PacketRequestBridge
     ''' <summary>
     ''' Does nothing when the application controller is not a MainController.
     ''' </summary>
-    Public Sub SendStatisticToDatamart(dmSection As DMStatisticSections) Implements IPacketRequestBridge.SendStatisticToDatamart
+    Public Sub SendStatisticToDatamart(dmSection As Interop.Datamart.DMStatisticSections) Implements IPacketRequestBridge.SendStatisticToDatamart
         Dim appController As MainController = TryCast(AMABaseController.Instance, MainController)
         If appController IsNot Nothing Then
             appController.DoSendStatisticToDatamart(dmSection, Nothing)
@@ -1218,7 +1218,7 @@ Public Class PacketRequestBridge
     ''' Returns Nothing when neither the API id nor the token changed. Otherwise it updates the
     ''' passed manager and returns that same object.
     ''' </summary>
-    Public Function EditApiInfo(manager As ManagerInfo) As ManagerInfo Implements IPacketRequestBridge.EditApiInfo
+    Public Function EditApiInfo(manager As OBVEVO.Domain.PacketRequest.ManagerInfo) As OBVEVO.Domain.PacketRequest.ManagerInfo Implements IPacketRequestBridge.EditApiInfo
         Dim bridge As New ResultDocsBridge(ManagerId, manager.INN, _owner)
         Dim rpAuth As New ManagerRPAuthData With {
                     .ApiId = manager.RpssApiId,
@@ -1254,7 +1254,7 @@ Public Class PacketRequestBridge
     ''' <summary>
     ''' Отправка письма через АПИ почты
     ''' </summary>
-    Public Sub CreateRpssMails(mailOuts As MailOutInfo(), manager As ManagerInfo) Implements IPacketRequestBridge.CreateRpssMails
+    Public Sub CreateRpssMails(mailOuts As MailOutInfo(), manager As OBVEVO.Domain.PacketRequest.ManagerInfo) Implements IPacketRequestBridge.CreateRpssMails
         Dim ownerForm As Form = TryCast(_owner, Form)
         If ownerForm IsNot Nothing Then
             ownerForm.Invoke(New Action(Sub()

@@ -580,7 +580,7 @@ Public Class ProcedureRegistrar
     ''' INN, OGRN and SNILS are sent only when the debtor has an INN. Without one all three go out
     ''' empty, even if OGRN or SNILS are filled. A missing Debtor also gives empty values.
     ''' </summary>
-    Private Sub SendStatistic(ByRef procedureInfo As CourtProcedureInfo, ByVal section As DMStatisticSections)
+    Private Sub SendStatistic(ByRef procedureInfo As CourtProcedureInfo, ByVal section As Interop.Datamart.DMStatisticSections)
         Dim DebtorInn As String = ""
         Dim DebtorOgrn As String = ""
         Dim DebtorSnils As String = ""

@@ -273,7 +273,7 @@ Partial Public Class ActionDocumentForm
         SendDatamartStatistic(DMStatisticSections.CreateServiceDocument)
     End Sub
 
-    Private Shared Sub SendDatamartStatistic(section As DMStatisticSections)
+    Private Shared Sub SendDatamartStatistic(section As Interop.Datamart.DMStatisticSections)
         Dim controller As MainController = TryCast(AMABaseController.Instance, MainController)
         If controller IsNot Nothing Then
             controller.DoSendStatisticToDatamart(section, Nothing)
@@ -374,8 +374,8 @@ Partial Public Class ActionDocumentForm
             End If
 
             If IsCurrentItemInGroupFour() Then
-                ReportWarnings.ShowTransferWarning(Me)
-                ReportWarnings.ShowInitialSaldoWarning(False, Me)
+                ReportWarningDialogs.ShowTransferSumsWarning(Me)
+                ReportWarningDialogs.ShowInitialSaldoWarning(False, Me)
             End If
 
             If IsIoManagerProcedure() AndAlso Settings.Instance.ShowWarningFromManagerIO Then

@@ -25,7 +25,7 @@ Public Class DeptorAccountForm
     Private _showLog As Boolean
     Private _contactId As Guid
     Private _manProcId As Guid
-    Private ReadOnly _projectGroup As ProjectGroup
+    Private ReadOnly _projectGroup As GARTARO.Domain.ProjectGroup
 
     Public Sub New()
         MyBase.New()

@@ -120,10 +120,10 @@ Public Partial Class FinReportDocGenForm
         End If
 
         ' AndAlso skips the unconfirmed-transactions prompt when the date is invalid.
-        If isValid AndAlso ReportWarnings.ConfirmUnconfirmedTransactions(processId, extDate, Me) Then
-            ReportWarnings.ShowTransferWarning(Me)
+        If isValid AndAlso ReportWarningDialogs.ConfirmUnconfirmedTransactions(processId, extDate, Me) Then
+            ReportWarningDialogs.ShowTransferSumsWarning(Me)
 
-            ReportWarnings.ShowInitialSaldoWarning(True, Me)
+            ReportWarningDialogs.ShowInitialSaldoWarning(True, Me)
 
             ' Only direct children are disabled, which covers the buttons through pnlButtons. They
             ' are re-enabled only when generation throws.

@@ -51,7 +51,7 @@ Namespace CreditorClaims
         ''' <param name="mpId">id процедуры</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function GetInfoForSubmitionMessage(ByVal mpId As Guid) As SubmitionMessageInfo Implements ISubmitionMessageProvider.GetInfoForSubmitionMessage
+        Public Function GetInfoForSubmitionMessage(ByVal mpId As Guid) As GARTARO.Documents.Domain.SubmitionMessageInfo Implements ISubmitionMessageProvider.GetInfoForSubmitionMessage
             ' Reads the procedure, manager, court contact and debtor rows for one procedure.
             ' Absent text values become String.Empty and absent dates DateTime.MinValue, so
             ' readers of the result must treat MinValue as not set.

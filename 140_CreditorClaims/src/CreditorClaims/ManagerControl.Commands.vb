@@ -148,7 +148,7 @@ Public Class DebtorsPropertyController : Inherits GridViewBase
     ''' <summary>
     ''' Доступные действия панели инструментов.
     ''' </summary>
-    Public Overrides ReadOnly Property ToolbarActions() As Action()
+    Public Overrides ReadOnly Property ToolbarActions() As OBVEVO.UIBase.Action()
         Get
             Return New Action() _
             {
@@ -163,7 +163,7 @@ Public Class DebtorsPropertyController : Inherits GridViewBase
     ''' <summary>
     ''' Доступные действия контекстного меню.
     ''' </summary>
-    Public Overrides ReadOnly Property PopupActions() As Action()
+    Public Overrides ReadOnly Property PopupActions() As OBVEVO.UIBase.Action()
         Get
             Return New Action() _
             {
@@ -284,8 +284,8 @@ Public Class DebtorsPropertyController : Inherits GridViewBase
     Public Class Actions2
 
         Public Shared AddAction As New OBVEVO.UIBase.ActionToolbar(DebtorsPropertyCommands.NewCommandName, "Добавить объект", "TAddButton.png") With {.IsAdd = True, .IsVisibleText = True}
-        Public Shared ShowPropertiesAction As New Action(DebtorsPropertyCommands.ShowPropertiesCommandName, "Свойства", "TOpenInfo.png")
-        Public Shared DeleteAction As Action = New OBVEVO.UIBase.ActionToolbar(DebtorsPropertyCommands.DeleteCommandName, "Удалить", "TDelete.png") With {.IsVisibleText = True}
+        Public Shared ShowPropertiesAction As New OBVEVO.UIBase.Action(DebtorsPropertyCommands.ShowPropertiesCommandName, "Свойства", "TOpenInfo.png")
+        Public Shared DeleteAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.ActionToolbar(DebtorsPropertyCommands.DeleteCommandName, "Удалить", "TDelete.png") With {.IsVisibleText = True}
 
     End Class
 

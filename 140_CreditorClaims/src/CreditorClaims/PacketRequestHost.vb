@@ -723,7 +723,7 @@ Public Class PacketRequestHost
         Return False
     End Function
 
-    Public Sub PrintEnvelopes(ByVal debtor As DebtorInfo, _
+    Public Sub PrintEnvelopes(ByVal debtor As OBVEVO.Domain.PacketRequest.DebtorInfo, _
                               ByVal orgs As OrganizationInfo(), _
                               Optional ByVal addressType As Integer = -1) Implements IPacketRequestBridge.PrintEnvelopes
         Try
@@ -878,7 +878,7 @@ Public Class PacketRequestHost
 
     Public Sub CreateRegulationContact(ByVal org As OrganizationInfo, _
                                        ByVal contactType As String, _
-                                       ByVal debtor As DebtorInfo, _
+                                       ByVal debtor As OBVEVO.Domain.PacketRequest.DebtorInfo, _
                                        ByVal manager As ManagerInfo, _
                                        Optional ByVal sendAllowed As Boolean = True) _
         Implements IPacketRequestBridge.CreateRegulationContact
@@ -1199,8 +1199,8 @@ Public Class PacketRequestHost
 
 #Region "Database"
 
-    Public Function OpenDebtorProps(ByVal debtorInfo As DebtorInfo,
-                                    ByVal tabName As String) As DebtorInfo Implements IPacketRequestBridge.OpenDebtorProps
+    Public Function OpenDebtorProps(ByVal debtorInfo As OBVEVO.Domain.PacketRequest.DebtorInfo,
+                                    ByVal tabName As String) As OBVEVO.Domain.PacketRequest.DebtorInfo Implements IPacketRequestBridge.OpenDebtorProps
         Using debtorForm = If(String.IsNullOrEmpty(tabName), New DebtorForm(ManProcId), _
                                                              New DebtorForm(ManProcId, tabName))
             Dim selreRa As System.Windows.Forms.DialogResult = debtorForm.ShowDialog(_owner)

@@ -4,7 +4,7 @@ Imports OBVEVO.Common
 Namespace CreditorClaims
 Public Class TransferWarningForm
 
-    Private _Type As ReportWarnings.WarningKind
+    Private _Type As ReportWarningDialogs.WarningKind
     Private _eEfrsbSetting As Boolean
 
     ''' <summary>
@@ -14,7 +14,7 @@ Public Class TransferWarningForm
         InitializeComponent()
     End Sub
 
-    Public Sub New(ByVal Type As ReportWarnings.WarningKind, Optional ByVal eEfrsbSetting As Boolean = True)
+    Public Sub New(ByVal Type As ReportWarningDialogs.WarningKind, Optional ByVal eEfrsbSetting As Boolean = True)
         Me._Type = Type
         Me._eEfrsbSetting = eEfrsbSetting
         InitializeComponent()
@@ -22,10 +22,10 @@ Public Class TransferWarningForm
     Private Sub ShowMessage()
         Select Case Me._Type
             ''Отчет о движении денежных средств
-            Case ReportWarnings.WarningKind.Transfer
+            Case ReportWarningDialogs.WarningKind.Transfer
                 Dim showTransfer = Settings.Instance.AConsiderTransferAccountTransactionsInTotalSum
                 Me.lblMessage.Text = GetMessageTransfer(showTransfer)
-            Case ReportWarnings.WarningKind.Saldo
+            Case ReportWarningDialogs.WarningKind.Saldo
                 Me.lblMessage.Text = GetMessageSaldo()
         End Select
     End Sub
@@ -34,9 +34,9 @@ Public Class TransferWarningForm
         '' Return True не отображать снова
         Select Case Me._Type
             ''Отчет о движении денежных средств
-            Case ReportWarnings.WarningKind.Transfer
+            Case ReportWarningDialogs.WarningKind.Transfer
                 Return Not Settings.Instance.ShowWarningAboutTransferSumsInManagerFinReport
-            Case ReportWarnings.WarningKind.Saldo
+            Case ReportWarningDialogs.WarningKind.Saldo
                 Return (Not Settings.Instance.ShowWarningAboutInitialSaldo)
             Case Else
                 Return False
@@ -93,12 +93,12 @@ Public Class TransferWarningForm
         '' будем ли мы показывать Warning или не показывать
         Select Case Me._Type
             ''Отчет о движении денежных средств
-            Case ReportWarnings.WarningKind.Transfer
+            Case ReportWarningDialogs.WarningKind.Transfer
                 ' Only the OK button saves the choice; closing the window from the title bar
                 ' leaves both settings unchanged. The checkbox means "hide", so the stored flag is
                 ' its inverse.
                 Settings.Instance.ShowWarningAboutTransferSumsInManagerFinReport = Not Me.cbDoNotShowAgain.Checked
-            Case ReportWarnings.WarningKind.Saldo
+            Case ReportWarningDialogs.WarningKind.Saldo
                 Settings.Instance.ShowWarningAboutInitialSaldo = Not Me.cbDoNotShowAgain.Checked
         End Select
     End Sub

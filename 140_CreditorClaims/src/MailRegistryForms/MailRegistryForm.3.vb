@@ -538,7 +538,7 @@ Namespace MailRegistryForms
             End If
         End Function
 
-        Private Function ValidateWeights(model As ValidationContext) As Boolean
+        Private Function ValidateWeights(model As OBVEVO.Common.Validation.ValidationContext) As Boolean
             ' True only when all included mail shares exactly one weight, e.g. 20, 20, 20. Weights
             ' 20 and 50, or no mail at all, give False, and then the weight text field is not
             ' checked.
@@ -566,7 +566,7 @@ Namespace MailRegistryForms
             Return model.Validated AndAlso (numberOfInvalidWeights = 0)
         End Function
 
-        Private Function ValidateWeightType(model As ValidationContext, NumOfTypes As Boolean) As Boolean
+        Private Function ValidateWeightType(model As OBVEVO.Common.Validation.ValidationContext, NumOfTypes As Boolean) As Boolean
             ' A read-only weight field is not validated, and its colour is left as is.
             If Not txtWeightType.[ReadOnly] Then
                 If Not NumOfTypes OrElse IsValidWeightText(txtWeightType.Text) Then

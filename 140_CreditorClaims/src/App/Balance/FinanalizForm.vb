@@ -75,7 +75,7 @@ Namespace App.Balance
         Protected _savedCell As DataGridCell
 
         Private ReadOnly _sourceManProcId As Guid
-        Private ReadOnly _projectGroup As ProjectGroup
+        Private ReadOnly _projectGroup As GARTARO.Domain.ProjectGroup
 
         Private intx As Integer = -1
 
