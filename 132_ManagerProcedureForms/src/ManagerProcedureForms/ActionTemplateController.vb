@@ -11,7 +11,7 @@ Namespace ManagerProcedureForms
     ''' and refresh, and to choosing the procedure held in AMAState.ProcedureID.
     ''' </summary>
     Public Class ActionTemplateController
-        Inherits ControllerBase
+        Inherits GridViewBase
 
         ''' <summary>
         ''' Holds the most recently constructed controller. Both the constructor and Create
@@ -128,7 +128,7 @@ Namespace ManagerProcedureForms
 
         Public Overrides ReadOnly Property PrintActions As OBVEVO.UIBase.Action()
             Get
-                Return New OBVEVO.UIBase.Action() {ControllerBase.PrintActionGroup.PrintAction, ControllerBase.PrintActionGroup.PrintPreviewAction}
+                Return New OBVEVO.UIBase.Action() {GridViewBase.PrintActionGroup.PrintAction, GridViewBase.PrintActionGroup.PrintPreviewAction}
             End Get
         End Property
 

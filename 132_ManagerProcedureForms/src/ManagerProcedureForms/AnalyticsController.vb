@@ -25,7 +25,7 @@ Namespace ManagerProcedureForms
 Public Class AnalyticsController
 
 
-    Inherits ControllerBase
+    Inherits GridViewBase
 
     Implements IDisposable
 

@@ -13,7 +13,7 @@ Imports OBVEVO.UIBase.Lookup
 
 Namespace ManagerProcedureForms
     Partial Public Class AssemblyController
-        Inherits ControllerBase
+        Inherits GridViewBase
 
         Public Sub UpdateFirstMeetingAndSendStatistic()
             AssemblyBO.UpdateIsFirstMeeting(AMAState.ManProcId)

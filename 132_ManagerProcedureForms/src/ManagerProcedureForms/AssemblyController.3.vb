@@ -14,7 +14,7 @@ Imports OBVEVO.UIBase
 
 Namespace ManagerProcedureForms
 Partial Public Class AssemblyController
-    Inherits ControllerBase
+    Inherits GridViewBase
 
     Public Function WorkersForMembersJson(dateJson As String) As String
         _log.WarnFormat("AssemblyController начали выполнение GetWorkersForMembers")

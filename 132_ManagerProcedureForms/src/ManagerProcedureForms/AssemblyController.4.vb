@@ -15,7 +15,7 @@ Imports System.Web.Script.Serialization
 
 Namespace ManagerProcedureForms
     Partial Public Class AssemblyController
-        Inherits ControllerBase
+        Inherits GridViewBase
 
         ''' <summary>
         ''' These actions identify the assembly sections by their string ids. The second argument is

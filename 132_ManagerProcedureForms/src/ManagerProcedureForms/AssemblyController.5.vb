@@ -1,6 +1,6 @@
 Namespace ManagerProcedureForms
     Partial Public Class AssemblyController
-        Inherits ControllerBase
+        Inherits GridViewBase
 
     End Class
 End Namespace

@@ -17,7 +17,7 @@ Imports OBVEVO.UIBase
 
 Namespace ManagerProcedureForms
 Partial Public Class AssemblyController
-    Inherits ControllerBase
+    Inherits GridViewBase
 
     Private Shared _log As ILog = OptimizationLog.Log
     Private Shared _logger As ILog = LogManager.GetLogger(GetType(AssemblyController))

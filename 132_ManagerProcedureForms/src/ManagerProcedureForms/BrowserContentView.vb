@@ -11,7 +11,7 @@ Namespace ManagerProcedureForms
 ''' its public IView, ILog and IAlert members are what page script calls.
 ''' </summary>
 Public MustInherit Class BrowserContentView
-    Inherits ContentViewContext
+    Inherits BaseContentView
     Implements IView, ILog, IAlert
 
     Public ReadOnly _browser As WebBrowser

@@ -3,7 +3,7 @@ Imports System.Windows.Forms.Integration
 
 Namespace ManagerProcedureForms
     Partial Class GridSectionControl
-        Inherits ContentViewContext
+        Inherits BaseContentView
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             If disposing Then

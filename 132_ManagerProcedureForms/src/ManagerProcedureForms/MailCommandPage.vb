@@ -8,7 +8,7 @@ Namespace ManagerProcedureForms
     ''' created is exposed through the shared MailControllerInstance.
     ''' </summary>
     Public Class MailCommandPage
-        Inherits ControllerBase
+        Inherits GridViewBase
 
         Private Shared ManagerInstance As MailCommandPage
 

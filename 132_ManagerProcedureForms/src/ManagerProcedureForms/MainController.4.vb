@@ -303,7 +303,7 @@ Namespace ManagerProcedureForms
 
 #Region "Private Methods"
 
-        Private Sub ShowSectionControl(ByVal view As ContentViewContext)
+        Private Sub ShowSectionControl(ByVal view As BaseContentView)
             AMAState.MainForm.pnlRightBottom.Controls.Clear()
             AMAState.MainForm.pnlRightBottom.Controls.Add(view)
             ' The view is added to the cleared panel and docked before LoadData runs.

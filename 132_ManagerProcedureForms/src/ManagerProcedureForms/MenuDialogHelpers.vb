@@ -62,7 +62,7 @@ Friend NotInheritable Class MenuDialogHelpers
     ''' </summary>
     ''' <param name="menuItem">Пункт меню, к которому добавляется список команд.</param>
     ''' <para name="controller">Контроллер, которому принадлежат команды.</para>
-    Public Shared Sub PopulateMenu(ByVal menuItem As ToolStripMenuItem, ByVal controller As ControllerBase)
+    Public Shared Sub PopulateMenu(ByVal menuItem As ToolStripMenuItem, ByVal controller As GridViewBase)
         PopulateMenuItems(menuItem, controller.ContentPopupActions, controller)
     End Sub
 
@@ -73,7 +73,7 @@ Friend NotInheritable Class MenuDialogHelpers
     ''' <para name="controller">Контроллер, которому принадлежат команды.</para>
     ''' <para name="aList">Список команд для добавления.</para>
     Public Shared Sub PopulateMenuItems(ByVal menuItem As ToolStripMenuItem,
-                 ByVal aList As IList, ByVal controller As ControllerBase)
+                 ByVal aList As IList, ByVal controller As GridViewBase)
 
         ' Clearing first makes repeated calls rebuild the menu instead of appending duplicates.
         menuItem.DropDownItems.Clear()
@@ -119,7 +119,7 @@ Friend NotInheritable Class MenuDialogHelpers
     ''' </summary>
     ''' <param name="menuItem">Пункт меню.</param>
     ''' <para name="controller">Контроллер, которому принадлежат команды.</para>
-    Public Shared Sub UpdateMenuState(ByVal menuItem As ToolStripMenuItem, ByVal controller As ControllerBase)
+    Public Shared Sub UpdateMenuState(ByVal menuItem As ToolStripMenuItem, ByVal controller As GridViewBase)
         Dim m As ToolStripMenuItem
 
         For Each m In menuItem.DropDownItems.OfType(Of ToolStripMenuItem)()

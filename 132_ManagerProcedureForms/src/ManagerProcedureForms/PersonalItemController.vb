@@ -14,7 +14,7 @@ Namespace ManagerProcedureForms
 ''' exports the property list to Excel and sends usage events.
 ''' </summary>
 Public Class PersonalItemController
-    Inherits ControllerBase
+    Inherits GridViewBase
 
 
     Private Const InventoryTemplateId As String = "{000001BD-0000-0000-0000-000000000000}"

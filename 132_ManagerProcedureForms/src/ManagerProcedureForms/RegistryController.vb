@@ -15,7 +15,7 @@ Namespace ManagerProcedureForms
 ''' Контролёр реестра кредиторов
 ''' </summary>
 Public Class RegistryController
-    Inherits ControllerBase
+    Inherits GridViewBase
     Private ReadOnly _logger As ILog = LogManager.GetLogger(GetType(RegistryController))
 
     ''' <summary>

@@ -80,7 +80,7 @@ Namespace ManagerProcedureForms
             OnLoaded()
         End Sub
 
-        Private Sub ShowContent(contentView As ContentViewContext)
+        Private Sub ShowContent(contentView As BaseContentView)
             ' Removes the previous section's view so that only one content view is ever docked.
             AMAState.FormActionTemplate.pnlRightBottom.Controls.Clear()
             AMAState.FormActionTemplate.pnlRightBottom.Controls.Add(DirectCast(contentView, Control))

@@ -6,7 +6,7 @@ Namespace ManagerProcedureForms
     ''' Command controller for the service-instruction command and for running page scripts.
     ''' </summary>
     Public Class ServiceInstructionCommands
-        Inherits ControllerBase
+        Inherits GridViewBase
 
         Public Sub New(view As OBVEVO.UIBase.IView)
             MyBase.New(view)

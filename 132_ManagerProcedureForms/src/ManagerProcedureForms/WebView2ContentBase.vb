@@ -11,7 +11,7 @@ Namespace ManagerProcedureForms
     ''' </summary>
     <Runtime.InteropServices.ComVisible(True)>
     Public MustInherit Class WebView2ContentBase
-        Inherits ContentViewContext
+        Inherits BaseContentView
         Implements OBVEVO.WebForms.IUserPermissionChecker
         Implements IAjax_external 'Интерфейс для вызова из JavaScript'
 

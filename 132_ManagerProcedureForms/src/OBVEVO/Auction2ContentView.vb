@@ -26,7 +26,7 @@ Namespace OBVEVO
 ''' </summary>
 <System.Runtime.InteropServices.ComVisible(True)> _
 Public Class Auction2ContentView
-    Inherits ContentViewContext
+    Inherits BaseContentView
     Implements IUserPermissionChecker, IAuctionRETPExternal
 
     Protected WithEvents _log As ILog = LogManager.GetLogger(GetType(Auction2ContentView))

@@ -20,7 +20,7 @@ Namespace OBVEVO
 ''' </summary>
 <ComVisible(True)>
 Public Class ElectroSKContentView
-    Inherits ContentViewContext
+    Inherits BaseContentView
     Implements IUserPermissionChecker
 
 
