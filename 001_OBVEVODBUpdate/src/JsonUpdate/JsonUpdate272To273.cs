@@ -14,7 +14,6 @@ using OBVEVO.Data.BO;
 using OBVEVO.Data.CreditorRegistryDSTableAdapters;
 using OBVEVO.Domain;
 using OBVEVO.Data.CS;
-using OBVEVO.Data.Npg;
 using System.Xml;
 using log4net.Config;
 using System.IO;
@@ -1161,7 +1160,7 @@ namespace OBVEVO.DBUpdate.JsonUpdate
             // separate contacts.
             row.contact_id = Guid.NewGuid ();
             row.lastname = name;
-            row.type_id = DBCommon.GetGuid (DBCommon.ContactType.UnfinishContact);
+            row.type_id = DBCommon.GetGuid (DBCommon.ContactType.Person);
             row.a_address = rdr["address"].ToString();
 
             var passports = GetPassport (rdr["passport"].ToString ());

@@ -5,7 +5,9 @@ using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Data.BO.Mail;
+using GARTARO.NameDeclension.Core;
 using log4net;
+using OBVEVO.Domain.Declension;
 
 namespace OBVEVO.DBUpdate.MailUpdate
 {
@@ -218,8 +220,8 @@ namespace OBVEVO.DBUpdate.MailUpdate
             // The request type is stored as text, so "13" and "11" are compared as strings; a
             // value like "013" would fall to the generic branch.
             if (mail.type_request == "13"
-                && (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнвентаризацияИОценкаИмущества))
-                    || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнвентаризацияИОценкаИмущества))))
+                && (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization))
+                    || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization))))
             {
                 includeReport = string.Format("{0} направлен запрос должнику с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу финансовому управляющему всех имеющихся банковских карт, ценных бумаг, товарно-материальных и иных ценностей.",
                                               !mail.Issend_dateNull() ? mail.send_date.ToShortDateString() : String.Empty)
@@ -227,15 +229,15 @@ namespace OBVEVO.DBUpdate.MailUpdate
             }
             else if (!mail.Istype_requestNull() && mail.type_request == "11")
             {
-                if (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.УведомлениеОНаблюдении))
-                    || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.УведомлениеОНаблюдении)))
+                if (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew))
+                    || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)))
                 {
                     includeReport = string.Format("{0} направлено уведомление органам управления должника об ограничениях и обязанностях должника в ходе наблюдения в соответствии со ст. 64 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ, а также запрошены сведения об имеющемся имуществе должника.",
                                                   !mail.Issend_dateNull() ? mail.send_date.ToShortDateString() : String.Empty)
                                                   .Trim();
                 }
-                else if (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтчетОНалоговойНагрузке))
-                         || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтчетОНалоговойНагрузке)))
+                else if (type.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew))
+                         || parentTupe.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)))
                 {
                     includeReport = string.Format("{0} направлен запрос руководителю должника с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу бухгалтерской и иной документации должника, печатей, штампов, материальных и иных ценностей конкурсному управляющему на основании абз. 2 п. 2 ст. 126 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ.",
                         !mail.Issend_dateNull() ? mail.send_date.ToShortDateString() : String.Empty)
@@ -255,7 +257,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                         string.Format(
                             "{0} направлен запрос об имеющемся имуществе должника руководителю должника {1}</td>",
                             !mail.Issend_dateNull() ? mail.send_date.ToShortDateString() : String.Empty,
-                            StringUtils.GetTextToPadezh(mail.sender, Padezh.ИменительныйПадеж)).Trim();
+                            DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.Nominative)).Trim();
                 }
             }
             else
@@ -268,7 +270,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                                               mail.IssenderNull() ? String.Empty : "в",
                                               mail.IssenderNull()
                                                   ? String.Empty
-                                                  : StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный))
+                                                  : DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition))
                                               .Trim();
             }
 
@@ -304,37 +306,37 @@ namespace OBVEVO.DBUpdate.MailUpdate
             DBCommon.RequestTypeEnum typeRequest = (DBCommon.RequestTypeEnum)typeReq;
             switch (typeRequest)
             {
-                case DBCommon.RequestTypeEnum.ПереченьНаименованийИсключительныхПравИныхПравНаРезультатыИнтеллектуальнойДеятельностиИСредстванИндивидуализации:
-                    reportString = string.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты интеллектуальной деятельности в {0}", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
+                case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Rospatent:
+                    reportString = string.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты интеллектуальной деятельности в {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
                     break;
-                case DBCommon.RequestTypeEnum.ЗапросОКолиЧестведенежнЫхСРедствнаСЧЕтеДолжникаВБанкеИлиИномКредитномУЧреждении:
-                    reportString = string.Format("Направлен запрос в {0} о наличии денежных средств на счете", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
+                case OBVEVO.Domain.PacketRequest.RequestTypeEnum.BankRequest:
+                    reportString = string.Format("Направлен запрос в {0} о наличии денежных средств на счете", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
                     break;
-                case DBCommon.RequestTypeEnum.УведомлениеОВведении:
-                    if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.УведомлениеОНаблюдении)
-                     || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.УведомлениеОНаблюдении))
+                case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Director:
+                    if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
+                     || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew))
                     {
                         reportString = "Направлено уведомление органам управления должника об ограничениях и обязанностях должника в ходе наблюдения в соответствии со ст. 64 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ, а также запрошены сведения об имеющемся имуществе должника.";
                     }
-                    else if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтчетОНалоговойНагрузке)
-                          || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтчетОНалоговойНагрузке))
+                    else if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+                          || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew))
                     {
                         reportString = "Направлен запрос руководителю должника с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу бухгалтерской и иной документации должника, печатей, штампов, материальных и иных ценностей конкурсному управляющему на основании абз. 2 п. 2 ст. 126 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ.";
                     }
                     else
                     {
-                        reportString = string.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", StringUtils.GetTextToPadezh(mail.sender, Padezh.ИменительныйПадеж));
+                        reportString = string.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.Nominative));
                     }
                     break;
-                case DBCommon.RequestTypeEnum.УведомлениеОВведенииПроцедурБанкротстваИнвентаризациИПодачиЗаявлениеОПризнаниииДолжникаБанкиртомИВведенииРеструктуризацииДолгов:
-                    if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнвентаризацияИОценкаИмущества) || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.ИнвентаризацияИОценкаИмущества))
+                case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Debtor:
+                    if (type == DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) || parentTupe == DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization))
                     {
                         reportString = "Направлен запрос должнику с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу финансовому управляющему всех имеющихся банковских карт, ценных бумаг, товарно-материальных и иных ценностей.";
                     }
                     // For other procedure types this request gives an empty sentence, so
                     // include_report is not set.
                     break;
-                case DBCommon.RequestTypeEnum.Иное:
+                case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Other:
                     reportString = "Направлен";
                     // The verb ending agrees with the document: "Направлена" for a name containing
                     // "заявка", "Направлен" for one containing "запрос", otherwise "Направлено".
@@ -351,14 +353,14 @@ namespace OBVEVO.DBUpdate.MailUpdate
                     // throw here.
                     if (!string.IsNullOrEmpty(mail.sender.Trim()))
                     {
-                        reportString += string.Format(" в {0}", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
+                        reportString += string.Format(" в {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
                     }
                     break;
                 default:
                     reportString = "Направлен запрос об имеющемся имуществе должника";
                     if (!string.IsNullOrEmpty(mail.sender.Trim()))
                     {
-                        reportString += string.Format(" в {0}", StringUtils.GetTextToPadezh(mail.sender, Padezh.Предложный));
+                        reportString += string.Format(" в {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
                     }
                     break;
             }
@@ -412,7 +414,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
             {
                 reportString = string.Format("{0} получен ответ от {1}{2}",
                     !mail.Isreceipt_dateNull() ? mail.receipt_date.ToShortDateString() : String.Empty,
-                    StringUtils.GetTextToPadezh(mail.sender, Padezh.Родительный),
+                    DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.Genitive),
                     !mail.IsnotesNull() ? ", который содержит следующие сведения: " + mail.notes : String.Empty)
                                            .Trim();
             }

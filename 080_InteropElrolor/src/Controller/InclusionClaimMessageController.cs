@@ -7,6 +7,7 @@ using OBVEVO.Data.BO;
 using OBVEVO.Data.DAO;
 using OBVEVO.Domain.Declension;
 using OBVEVO.Domain.Efrsb;
+using CreditorSelectForEfsrb = OBVEVO.Domain.Efrsb.CreditorSelectForEfsrb;
 using OBVEVO.Subsidiary.Data;
 using System;
 using System.Collections.Generic;
@@ -253,7 +254,7 @@ namespace Interop.Elrolor.Controller
             {
                 return string.Empty;
             }
-            return StringUtils.GetTextToPadezh(contactRow.lastname, Padezh.Vinitelny);
+            return StringUtils.GetTextToPadezh(contactRow.lastname, Padezh.Accusative);
         }
 
         private static string GetVerdictNumber(ManagerProcedureDS.ManagerProcedureRow manProcRow)
@@ -332,28 +333,28 @@ namespace Interop.Elrolor.Controller
 
             switch (procedureType)
             {
-                case ManagerProcedureType.Indefinite:
-                case ManagerProcedureType.Parent:
+                case ManagerProcedureType.ObservationNew:
+                case ManagerProcedureType.Observation:
                     // As acting manager the adjective takes the genitive form, to agree with
                     // "исполняющий обязанности". Procedure types not listed here get no adjective.
                     sb.Append(manProcRow.is_iomanager ? "временного" : "временный");
                     break;
 
-                case ManagerProcedureType.Competetive:
-                case ManagerProcedureType.Reformation:
-                case ManagerProcedureType.Liquidation:
-                case ManagerProcedureType.Mortgage:
+                case ManagerProcedureType.CompetitiveProceedingsNew:
+                case ManagerProcedureType.AbsentDebtorNew:
+                case ManagerProcedureType.CompetitiveProceedings:
+                case ManagerProcedureType.AbsentDebtor:
                     sb.Append(manProcRow.is_iomanager ? "конкурсного" : "конкурсный");
                     break;
 
-                case ManagerProcedureType.External:
-                case ManagerProcedureType.ExternalFu:
+                case ManagerProcedureType.ExternalManagementNew:
+                case ManagerProcedureType.ExternalManagement:
                     sb.Append(manProcRow.is_iomanager ? "внешнего" : "внешний");
                     break;
 
-                case ManagerProcedureType.ExternalFi:
-                case ManagerProcedureType.ExternalMfu:
-                case ManagerProcedureType.ExternalMfi:
+                case ManagerProcedureType.DebtRestructuring:
+                case ManagerProcedureType.PropertyRealization:
+                case ManagerProcedureType.DeceasedDebtor:
                     sb.Append(manProcRow.is_iomanager ? "финансового" : "финансовый");
                     break;
             }
@@ -480,7 +481,7 @@ namespace Interop.Elrolor.Controller
                                                                           claim.ContactRow.IslastnameNull() ? string.Empty : claim.ContactRow.lastname);
                 // The last argument is the inverse of sex. It is passed on to the declension
                 // library as it stands.
-                fio = MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(fio, Padezh.Imenitelny, !claim.ContactRow.sex);
+                fio = MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(fio, Padezh.Nominative, !claim.ContactRow.sex);
             }
             else
             {

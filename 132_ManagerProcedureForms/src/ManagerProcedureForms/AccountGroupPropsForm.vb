@@ -62,7 +62,7 @@ Public Class AccountGroupPropsForm
 
         Dim bridge As New DebtorAccountBridge
         Dim mprocId = CType(AMABaseController.Instance, MainController).AMAState.ManProcId
-        Dim theDeptorAccountForm = New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount(_sonDoc, _creditorClaimDate, bridge, _deptorAccountDS, mprocId, _managerProcId, AmaState.CurrentManager.Id, False, False, False)
+        Dim theDeptorAccountForm = New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount(_sonDoc, _creditorClaimDate, bridge, _deptorAccountDS, mprocId, _managerProcId, WorkspaceState.CurrentUser.Id, False, False, False)
         ' NewRow only builds a detached row used as a template; it is never added to the table.
         Dim newRow = CType(_deptorAccountDS.DeptorAccount.NewRow(), DeptorAccountDS.DeptorAccountRow)
         newRow.account_type = DebtorBankAccount.AccountTypeId.DeptorAccount
@@ -94,18 +94,18 @@ Public Class AccountGroupPropsForm
         Dim param As String = String.Empty
         ' Procedure types not listed send an empty label.
         Select Case PMT
-            Case ManagerProcedureType.Seed, ManagerProcedureType.ProcessFL
+            Case ManagerProcedureType.Observation, ManagerProcedureType.ObservationNew
                 param = "Н"
-            Case ManagerProcedureType.SamoRealization, ManagerProcedureType.ProcessEntityProvodstvo
+            Case ManagerProcedureType.CompetitiveProceedings, ManagerProcedureType.CompetitiveProceedingsNew
                 param = "КП"
 
-            Case ManagerProcedureType.VnVA, ManagerProcedureType.ProcessEFRSB
+            Case ManagerProcedureType.ExternalManagement, ManagerProcedureType.ExternalManagementNew
                 param = "ВУ"
-            Case ManagerProcedureType.ProcessOD, ManagerProcedureType.ProcessEntityOD
+            Case ManagerProcedureType.AbsentDebtor, ManagerProcedureType.AbsentDebtorNew
                 param = "ОД"
-            Case ManagerProcedureType.RD
+            Case ManagerProcedureType.DebtRestructuring
                 param = "РД"
-            Case ManagerProcedureType.RI
+            Case ManagerProcedureType.PropertyRealization
                 param = "РИ"
         End Select
 

@@ -80,7 +80,7 @@ Partial Public Class AccountTransactionForm
                 Dim selectedAccountRow = CType(_debtorAccountDataSet.DeptorAccount.NewRow(), DeptorAccountDS.DeptorAccountRow)
 
                 Dim sf As Guid = CType(AMABaseController.Instance, MainController).AMAState.ManProcId
-                Dim ownerForm As New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, AmaState.MaxSupportDate, debtorAccountBridge, _debtorAccountDataSet, sf, GetManProcRow.deptor_id, AmaState.CurrentManager.Id, False, False, False)
+                Dim ownerForm As New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, WorkspaceState.MaxSupportDate, debtorAccountBridge, _debtorAccountDataSet, sf, GetManProcRow.deptor_id, WorkspaceState.CurrentUser.Id, False, False, False)
 
                 ' The type comes from the paired account combo. With nothing picked there, the
                 ' type is the enum's zero value.
@@ -184,7 +184,7 @@ Partial Public Class AccountTransactionForm
             ElseIf CDbl(group) = 3 Then
                 accountType = DBCommon.AccountTypeEnum.Pledge
             ElseIf CDbl(group) = 4 Then
-                accountType = DBCommon.AccountTypeEnum.Deposit
+                accountType = DBCommon.AccountTypeEnum.Earnest
             End If
             result = accountType
         End If
@@ -317,7 +317,7 @@ Partial Public Class AccountTransactionForm
                 Exit Sub
             End If
 
-            If item.Name.Equals("Задатки") AndAlso accountType = DBCommon.AccountTypeEnum.Deposit Then
+            If item.Name.Equals("Задатки") AndAlso accountType = DBCommon.AccountTypeEnum.Earnest Then
                 combo.SelectedIndex = i
                 Exit Sub
             End If

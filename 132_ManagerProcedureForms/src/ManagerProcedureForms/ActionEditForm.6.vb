@@ -189,7 +189,7 @@ Partial Public Class ActionEditForm
                         ' Определение Видимости списка параметров
                         Dim bParamVisible As Boolean
                         bParamVisible = (_generationContext.paramCache.Props.Count > 0) AndAlso
-                            ((State.State.CurrentItem IsNot Nothing) OrElse (Not (State.StateT.CurrentItemT.Kind = OBVEVO.Data.DBCommon.DocumentType.doc_report)))
+                            ((State.State.CurrentItem IsNot Nothing) OrElse (Not (State.StateT.CurrentItemT.Kind = OBVEVO.Data.DBCommon.DocumentType.Report)))
 
                         ctlParamGrid.Visible = bParamVisible
                         cbCopyFile.Visible = bParamVisible
@@ -331,7 +331,7 @@ Partial Public Class ActionEditForm
         ' Edit permission is checked only in the ProPlus edition. Otherwise the action is always
         ' editable.
         If OBVEVO.Common.Common.g_IsProPlus Then
-            canEdit = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update)
+            canEdit = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update)
         End If
         chkDone.Enabled = canEdit
         chkHided.Checked = DBCommon.BoolDBValue(_viewActionRow, "a_is_hided")

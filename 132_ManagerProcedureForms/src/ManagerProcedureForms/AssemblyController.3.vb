@@ -14,7 +14,7 @@ Imports OBVEVO.UIBase
 
 Namespace ManagerProcedureForms
 Partial Public Class AssemblyController
-    Inherits ControllerBase
+    Inherits GridViewBase
 
     Public Function WorkersForMembersJson(dateJson As String) As String
         _log.WarnFormat("AssemblyController начали выполнение GetWorkersForMembers")
@@ -74,65 +74,65 @@ Partial Public Class AssemblyController
         If AssemblyType = OBVEVO.Data.BO.AssemblyType.NotifyCommetteeAssembly Then
             'собыраем док - Уведомление или заседание кропами
             If (DBCommon.ProcedureForPhysical(procedureOrigId)) Then
-                docGuid = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.NotifyCommetteeAssemblyForPerson)
+                docGuid = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.PhysicalPerson)
             Else
-                docGuid = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.NotifyCommetteeAssemblyForCompany)
+                docGuid = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.UnPhysicalPerson)
             End If
         ElseIf AssemblyType = OBVEVO.Data.BO.AssemblyType.NotifyWorkerAssembly Then
                 ' A procedure type with no matching Case leaves docGuid as Guid.Empty, so the
                 ' check below skips opening the document form.
                 Select Case procedureOrigId
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Reconstruction),
-                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.Restructing)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation),
+                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
 
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.ReconstructionAndRestructing)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeSupervision)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.ReconstructionAndRestructing)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblySupervision)
                         End If
 
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcySimple),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyAbridged)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
 
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.Bankruptcy)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeBankruptcy)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.Bankruptcy)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyBanktucy)
                         End If
 
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRehabilitation),
-                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRehabilitationNew)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor),
+                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
 
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.FinancialRecovery)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeRealization)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.FinancialRecovery)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyRealization)
                         End If
 
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement),
                      DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.ExternalManagement)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeExternal)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.ExternalManagement)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyExternal)
                         End If
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AmicableAgreement)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.AmicableAgreement)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeWorldRules)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.AmicableAgreement)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyWorldRules)
                         End If
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                         If assemblyAdapter.IsAbsentee Then
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.RestructuringIndividuals)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyAbsenteeTemplate.NotifyWorkerAssemblyAbsenteeReorganization)
                         Else
-                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.RestructuringIndividuals)
+                            docGuid = DBCommon.GetGuid(DBCommon.NotifyWorkerAssemblyTemplate.NotifyWorkerAssemblyReorganization)
                         End If
 
                 End Select
@@ -151,30 +151,30 @@ Partial Public Class AssemblyController
 
             Else
                 Select Case procedureOrigId
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Reconstruction),
-                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.Restructing)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.ReconstructionAndRestructing)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation),
+                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblySupervision)
 
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcySimple),
-                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyAbridged)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.Bankruptcy)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings),
+                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyBankrupct)
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRehabilitation),
-                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRehabilitationNew)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.FinancialRecovery)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor),
+                         DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyRealization)
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement),
                          DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.ExternalManagement)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyExternal)
 
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AmicableAgreement)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.AmicableAgreement)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyGlobalRule)
 
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.RestructuringIndividuals)
-                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ReorganizationOfLegalEntities)
-                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.RestructuringIndividuals)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyReorganization)
+                    Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
+                        docGuid = DBCommon.GetGuid(DBCommon.NotifyAssemblyTemplate.NotifyAssemblyReorganization)
                 End Select
 
                 ' Statistics are sent only for in-person meetings of the default meeting type.
@@ -195,8 +195,8 @@ Partial Public Class AssemblyController
                 ' The stored current meeting date and ID are rewritten together, and only when the
                 ' stored date differs from the cached meeting's date.
                 If GetCurrentAssemblyDate(Me.AssemblyType) <> assemblyAdapter.AssemblyDate Then
-                    BO.ManagerProcedureBO.SetCurrentAssemblyDate(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, assemblyAdapter.AssemblyDate, False)
-                    BO.ManagerProcedureBO.SetCurrentAssemblyIdByType(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, assemblyAdapter.AssemblyID, Me.AssemblyType)
+                    BO.ManagerProcedureBO.SetCurrentAssemblyDate(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, assemblyAdapter.AssemblyDate, False)
+                    BO.ManagerProcedureBO.SetCurrentAssemblyIdByType(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, assemblyAdapter.AssemblyID, Me.AssemblyType)
                 End If
 
                 Dim document = New ActionEditForm(AMAState.ManProcId, row.action_id, row.document_id, CType(View, Form), True, Nothing, AddressOf AfterFoprmClosedHandler, "")
@@ -308,7 +308,7 @@ Partial Public Class AssemblyController
                         For Each representativeId In g.[Select](Function(y) y.Id)
                             Dim representativeRow = BO.AssemblyRepresentativeBO.GetByID(representativeId).AssemblyRepresentative.FirstOrDefault()
                             If (representativeRow IsNot Nothing) Then
-                                myListToPrintEnv.Add(EnvelopeBuilder.CreateRepresentativeEnvelope(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, fromWho, representativeRow, AddressKind.DefaultAddress, AMAState.DebtorID))
+                                myListToPrintEnv.Add(EnvelopeBuilder.CreateRepresentativeEnvelope(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, fromWho, representativeRow, AddressKind.DefaultAddress, AMAState.DebtorID))
                             End If
                         Next
 
@@ -316,7 +316,7 @@ Partial Public Class AssemblyController
                         ' Committee members are not looked up. Name and address come straight from
                         ' the JSON.
                         For Each member In g
-                            myListToPrintEnv.Add(EnvelopeBuilder.CreateAddresseeEnvelope(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, fromWho, member.FullName, member.Address, AddressKind.DefaultAddress, AMAState.DebtorID))
+                            myListToPrintEnv.Add(EnvelopeBuilder.CreateAddresseeEnvelope(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, fromWho, member.FullName, member.Address, AddressKind.DefaultAddress, AMAState.DebtorID))
                         Next
                     Case Else
                         For Each id In g.[Select](Function(y) y.Id)
@@ -324,7 +324,7 @@ Partial Public Class AssemblyController
                             ' hold fewer envelopes than members sent.
                             Dim workerRow = BO.ContactBO.GetById(id, Nothing, Nothing).Contact.FirstOrDefault()
                             If (workerRow IsNot Nothing) Then
-                                myListToPrintEnv.Add(EnvelopeBuilder.CreateContactEnvelope(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, fromWho, workerRow, AddressKind.DefaultAddress, AMAState.DebtorID))
+                                myListToPrintEnv.Add(EnvelopeBuilder.CreateContactEnvelope(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, fromWho, workerRow, AddressKind.DefaultAddress, AMAState.DebtorID))
                             End If
                         Next
                 End Select
@@ -345,7 +345,7 @@ Partial Public Class AssemblyController
         Dim tSetting As New FormDataAboutMessageEfrsbSetting()
 
         ' Once MaxSupportDate is in the past, the button to find a message by number is hidden.
-        If ManagerProcedureForms.AmaState.MaxSupportDate < DateTime.Now Then
+        If CreditorClaims.WorkspaceState.MaxSupportDate < DateTime.Now Then
             tSetting.HideFindByMessageNumberBtn = True
         End If
         Dim ResultDataAboutMessageEfrsbModel As DataAboutMessageEfrsbModel = OpenFormDataAboutMessageEfrsb(tempDataAboutMessageEfrsbModel, pageMessage, tSetting, AMAState.MainForm)
@@ -442,7 +442,7 @@ Partial Public Class AssemblyController
 
         Dim tSetting As New FormDataAboutMessageEfrsbSetting()
 
-        If ManagerProcedureForms.AmaState.MaxSupportDate < DateTime.Now Then
+        If CreditorClaims.WorkspaceState.MaxSupportDate < DateTime.Now Then
             tSetting.HideFindByMessageNumberBtn = True
         End If
 

@@ -148,13 +148,13 @@ Namespace ManagerProcedureForms
             ' The procedure and its parent are both checked, so a child procedure gets the action
             ' of its parent's type. The first matching type wins, and if none matches, actionId
             ' stays Guid.Empty.
-            If procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrBounty)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrBounty)) Then
+            If procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) Then
                 actionId = New Guid("{00000537-0000-0000-0000-000000000000}")
-            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrCrisListDateActive)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrCrisListDateActive)) Then
+            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) Then
                 actionId = New Guid("{000003F2-0000-0000-0000-000000000000}")
-            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrCrisListDateEnd)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankrCrisListDateEnd)) Then
+            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) Then
                 actionId = New Guid("{00000520-0000-0000-0000-000000000000}")
-            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinListDateActive)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinListDateActive)) Then
+            ElseIf procID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) OrElse parentProcID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
                 actionId = New Guid("{000004C0-0000-0000-0000-000000000000}")
             End If
 
@@ -212,14 +212,14 @@ Namespace ManagerProcedureForms
 
         Public Function GetSupportIsActive() As Boolean Implements ISubsidiaryBridge.GetSupportIsActive
             ' The support state is refreshed before MaxSupportDate is read.
-            AmaState.CheckSupport()
+            WorkspaceState.CheckSupport()
             ' Whole days are compared, so support ending today still counts as active.
-            Return AmaState.MaxSupportDate.Date.CompareTo(DateTime.Now.Date) >= 0
+            Return WorkspaceState.MaxSupportDate.Date.CompareTo(DateTime.Now.Date) >= 0
         End Function
 
         Public Sub ShowActivateSupportForm() Implements ISubsidiaryBridge.ShowActivateSupportForm
             LicenseManager3.OpenRsitBuyPage()
-            AmaState.CheckSupport()
+            WorkspaceState.CheckSupport()
         End Sub
 
         Public Function GetIsTrial() As Boolean Implements ISubsidiaryBridge.GetIsTrial
@@ -262,7 +262,7 @@ Namespace ManagerProcedureForms
                                 Try
                                     Dim projectGroup = GARTARO.Data.CS.UserPermission.ProjectGroupController.Instance.GetByManProcId(manProcId, Nothing)
 
-                                    If Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
+                                    If Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
                                         Alert.Warning(Nothing, GARTARO.UserPermission.PermissionChecker.NotEnoughAccessLevel())
                                         ' Without Update permission the method leaves before
                                         ' saving, and Using still disposes the dialog.
@@ -322,8 +322,8 @@ Namespace ManagerProcedureForms
 
             transSettings.Procedures = transProcedures
             transSettings.AMAVersion = OBVEVO.Common.Settings.Instance.PRODUCT_VERSION_FULL.ToString()
-            transSettings.ManagerId = AmaState.CurrentManagerId
-            transSettings.UserId = AmaState.CurrentManager.Id
+            transSettings.ManagerId = WorkspaceState.CurrentManagerId
+            transSettings.UserId = WorkspaceState.CurrentUser.Id
             transSettings.SaveCourtDocs = False
             transSettings.GetCourtDates = False
             transSettings.AddElrolorOutcomes = False
@@ -338,7 +338,7 @@ Namespace ManagerProcedureForms
             transSettings.Procedures = transProcedures
             transSettings.Token = token
             transSettings.ContractNumber = LicenseManager2.ContractNumber
-            transSettings.ProductEdition = AmaState.ProductEdition
+            transSettings.ProductEdition = WorkspaceState.ProductEdition
             transSettings.SendKmForBidding = False
             transSettings.IsSendDebtorsDebt = False
             ' Control persons are requested only with an active subscription. Every other transfer

@@ -43,7 +43,7 @@ Public Class KommersantMessageBridge
     ''' DateTime.MinValue, Guid.Empty or False, so consumers must test those defaults rather than
     ''' Nothing. The case number is the one exception.
     ''' </summary>
-    Public Function GetInfoForSubmitionMessage(documentId As Guid) As SubmitionMessageInfo Implements ISubmitionMessageProvider.GetInfoForSubmitionMessage
+    Public Function GetInfoForSubmitionMessage(documentId As Guid) As GARTARO.Documents.Domain.SubmitionMessageInfo Implements ISubmitionMessageProvider.GetInfoForSubmitionMessage
 
         Dim mpdr As ManagerProcedureDS.ManagerProcedureRow = ManagerProcedureBO.GetByManProcId(documentId).ManagerProcedure.FirstOrDefault()
 
@@ -93,7 +93,7 @@ Public Class KommersantMessageBridge
                                               procAssignFoundation,
                                               procStartResolution,
                                               managerAssignResolution,
-                                              DBCommon.GetGuid(DBCommon.GetProcedureType(mpdr.procedure_id, Nothing)).Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Evrono)))
+                                              DBCommon.GetGuid(DBCommon.GetProcedureType(mpdr.procedure_id, Nothing)).Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)))
 
         Dim managerName As String = String.Empty
         Dim managerInn As String = String.Empty
@@ -316,7 +316,7 @@ Public Class KommersantMessageBridge
         queriesRequester.DoSendStatisticToDatamart(statisticSection, Nothing)
     End Sub
 
-    Public Function GetSystemProcedureId(manProcId As Guid) As Guid Implements KommersantMessages.IKommersantMessagesBridge.GetSystemProcedureId
+    Public Function GetSystemProcedureId(manProcId As Guid) As Guid Implements ISubmitionMessageProvider.GetSystemProcedureId
         Return DBCommon.GetGuid(DBCommon.GetProcedureType(manProcId, Nothing))
 
     End Function

@@ -7,13 +7,12 @@ Imports OBVEVO.UIBase
 Imports GARTARO.Data.CS.UserPermission
 Imports GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
 Imports GARTARO.Common.CS
-Imports Datamart = Interop.Datamart
 Imports OBVEVO.Analytics
 
 Namespace ManagerProcedureForms
     Partial Public Class MainController
         Inherits AMABaseController
-        Implements Datamart.IDatamartSender
+        Implements Interop.Datamart.IDatamartSender
 
 #Region "Properties"
 
@@ -79,24 +78,24 @@ Namespace ManagerProcedureForms
             ' opens. A match on either procedure_id or p_parent_id blocks it.
             Dim mpdsServer As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
             If mpdsServer.ManagerProcedure.Count > 0 Then
-                If mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) OrElse
-                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) OrElse
-                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ФинансовоеОздоровление)) OrElse
-                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Наблюдение)) OrElse
-                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтсутствующийДолжник)) OrElse
-                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтсутствующийДолжник)) OrElse
-                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВнешнееУправление)) OrElse
-                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВнешнееУправление)) Then
+                If mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)) OrElse
+                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) OrElse
+                    mpdsServer.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
                     Alert.Info(Nothing, "Данный функционал доступен только в процедурах физлиц (РИ, РД, УД)")
                     Exit Sub
                 End If
             End If
             Dim mDepositBridge As New DepositBridge
-            Using form As New FormAnalysisOfCompletedProcedure(mDepositBridge, ManagerProcedureForms.AmaState.CurrentManagerId, Common.g_IsProPlus)
+            Using form As New FormAnalysisOfCompletedProcedure(mDepositBridge, CreditorClaims.WorkspaceState.CurrentManagerId, Common.g_IsProPlus)
                 form.ShowDialog(AMAState.MainForm)
                 ' Statistics are sent once the modal dialog returns, whatever its result, while
                 ' the form is still undisposed.
-                DoSendStatisticToDatamart(Datamart.DMStatisticSections.ExpressAnalysis, Nothing)
+                DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ExpressAnalysis, Nothing)
             End Using
         End Sub
 
@@ -147,7 +146,7 @@ Namespace ManagerProcedureForms
             ' registry number and INN, which requires CurrentManagerId to resolve to a row;
             ' otherwise indexing throws and callers open the URL without auth.
             If Not Common.g_IsProPlus Then
-                Dim managerRow As ManagerDS.ManagerRow = ManagerBO.GetById(ManagerProcedureForms.AmaState.CurrentManagerId).Manager(0)
+                Dim managerRow As ManagerDS.ManagerRow = ManagerBO.GetById(CreditorClaims.WorkspaceState.CurrentManagerId).Manager(0)
                 manager = New gartaro.datamart.Client.Manager_for_auth
                 manager.name = managerRow.firstname
                 manager.surname = managerRow.lastname
@@ -211,9 +210,9 @@ Namespace ManagerProcedureForms
             Else
                 Dim procedureId = dsManagerProcedure.ManagerProcedure(0).procedure_id
                 Dim proc_parent_id = dsManagerProcedure.ManagerProcedure(0).p_parent_id
-                If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмущества) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмущества) OrElse
-                    procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеструктуризацияДолгов) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеструктуризацияДолгов) OrElse
-                    procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.УрегулированиеДолгов) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.УрегулированиеДолгов) Then
+                If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+                    procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                    procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) OrElse proc_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                     Return True
                 Else
                     Return False
@@ -232,9 +231,9 @@ Namespace ManagerProcedureForms
                 Dim parentProcId = dsManagerProcedure.ManagerProcedure(0).p_parent_id
                 If dsManagerProcedure.ManagerProcedure.Count = 0 Then
                     Return False
-                ElseIf (procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмущества) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмущества) _
-                    OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство) _
-                    OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.УрегулированиеДолгов) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.УрегулированиеДолгов)) Then
+                ElseIf (procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) _
+                    OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) _
+                    OrElse procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) OrElse parentProcId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)) Then
                     Return True
                 Else
                     Return False
@@ -250,12 +249,12 @@ Namespace ManagerProcedureForms
         Protected Function CanShowDebtorsMeeting(ByVal sSectionName As String) As Boolean
             Dim dsManagerProcedure As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
             If dsManagerProcedure.ManagerProcedure.Count > 0 AndAlso AMAState.IsBuilderDeptor Then
-                If dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) OrElse
-                dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) OrElse
-                dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтсутствующийДолжник)) OrElse
-                dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтсутствующийДолжник)) OrElse
-                dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВнешнееУправление)) OrElse
-                     dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВнешнееУправление)) Then
+                If dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse
+                dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse
+                dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse
+                dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse
+                dsManagerProcedure.ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) OrElse
+                     dsManagerProcedure.ManagerProcedure(0).p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) Then
 
                     Return True
                 End If
@@ -291,7 +290,7 @@ Namespace ManagerProcedureForms
         Protected Function CanOpenAssemblySection(ByVal sSectionName As String) As Boolean
             ' In УД procedures only "AssemblyCreditorSection" may open. Any other name shows an
             ' alert and returns False before the refresh test runs.
-            If Me.IsProcedureOfType(Me.AMAState.ProcedureID, DBCommon.ManagerProcedureType.УрегулированиеДолгов) AndAlso sSectionName <> "AssemblyCreditorSection" Then
+            If Me.IsProcedureOfType(Me.AMAState.ProcedureID, DBCommon.ManagerProcedureType.DeceasedDebtor) AndAlso sSectionName <> "AssemblyCreditorSection" Then
                 Alert.Info(Me.AMAState.MainForm, "Данный вид собраний временно недоступен для процедур УД")
                 Return False
             End If
@@ -304,7 +303,7 @@ Namespace ManagerProcedureForms
 
 #Region "Private Methods"
 
-        Private Sub ShowSectionControl(ByVal view As ContentViewContext)
+        Private Sub ShowSectionControl(ByVal view As BaseContentView)
             AMAState.MainForm.pnlRightBottom.Controls.Clear()
             AMAState.MainForm.pnlRightBottom.Controls.Add(view)
             ' The view is added to the cleared panel and docked before LoadData runs.
@@ -379,10 +378,10 @@ Namespace ManagerProcedureForms
         Private Sub ApplyCurrentProcedureSelection()
             ' Same argument order difference: GetManProcID(manager, procedure, debtor) against
             ' SelectManagerProcedure(manager, debtor, procedure).
-            If ManagerProcedureBO.GetManProcID(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, Nothing) = Guid.Empty Then
+            If ManagerProcedureBO.GetManProcID(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, Nothing) = Guid.Empty Then
                 SelectManagerProcedure(Guid.Empty, Guid.Empty, Guid.Empty, Nothing)
             Else
-                SelectManagerProcedure(ManagerProcedureForms.AmaState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, Nothing)
+                SelectManagerProcedure(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ProcedureID, Nothing)
             End If
         End Sub
 
@@ -396,17 +395,17 @@ Namespace ManagerProcedureForms
             If manProcId <> Guid.Empty AndAlso Common.g_IsProPlus Then
                 Try
                     AMAState.ProjectGroup = ProjectGroupController.Instance.GetByManProcId(manProcId, connection)
-                    role = ManagerProcedureForms.AmaState.CurrentManager.UserRoles.FirstOrDefault(AddressOf IsCurrentProjectGroupUser)
+                    role = CreditorClaims.WorkspaceState.CurrentUser.UserRoles.FirstOrDefault(AddressOf IsCurrentProjectGroupUser)
                     Dim roleTitle As String = "Неизвестно"
                     If role IsNot Nothing Then
                         roleTitle = role.Role.Title
                     End If
-                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1} - {2})", ManagerProcedureForms.AmaState.CurrentManagerName, AMAState.ProjectGroup.Title, roleTitle)
+                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1} - {2})", CreditorClaims.WorkspaceState.CurrentManagerName, AMAState.ProjectGroup.Title, roleTitle)
                 Catch ex As Exception
-                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1})", ManagerProcedureForms.AmaState.CurrentManagerName, AMAState.ProjectGroup.Title)
+                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1})", CreditorClaims.WorkspaceState.CurrentManagerName, AMAState.ProjectGroup.Title)
                 End Try
             Else
-                sb.AppendFormat("Помощник арбитражного управляющего ({0})", ManagerProcedureForms.AmaState.CurrentManagerName)
+                sb.AppendFormat("Помощник арбитражного управляющего ({0})", CreditorClaims.WorkspaceState.CurrentManagerName)
             End If
             If Settings.Instance.IsLocalDB Then
                 sb.Append(" [Автономный режим]")
@@ -431,9 +430,9 @@ Namespace ManagerProcedureForms
             Dim isDevelopersView As Boolean
             If AMAState.CurrentSection.Equals("AssemblyDevelopers") Then
                 If Not AMAState.IsBuilderDeptor OrElse
-                   (AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ОтсутствующийДолжник)) OrElse
-                    AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)) OrElse
-                    AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ВнешнееУправление))) Then
+                   (AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)) OrElse
+                    AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse
+                    AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew))) Then
                     isDevelopersView = Not AMAState.IsBuilderDeptor
                 Else
                     isDevelopersView = True
@@ -442,7 +441,7 @@ Namespace ManagerProcedureForms
                 isDevelopersView = False
             End If
             Dim cCondition As Boolean
-            cCondition = IsProcedureOfType(AMAState.ProcedureID, DBCommon.ManagerProcedureType.УрегулированиеДолгов) AndAlso AMAState.LastAssemblySection <> "AssemblyCreditorSection"
+            cCondition = IsProcedureOfType(AMAState.ProcedureID, DBCommon.ManagerProcedureType.DeceasedDebtor) AndAlso AMAState.LastAssemblySection <> "AssemblyCreditorSection"
             Return isDevelopersView OrElse cCondition
         End Function
 
@@ -451,8 +450,8 @@ Namespace ManagerProcedureForms
                    AMAState.CurrentSection.Equals("Auction2") Then
                 ' Auction sections are kept only when ProcedureID is exactly РИ or КП; parent ids
                 ' are not consulted. Any other procedure moves the view to the massa section.
-                If (Not AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.РеализацияИмущества)) AndAlso
-                           Not AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство))) Then
+                If (Not AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) AndAlso
+                           Not AMAState.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew))) Then
                     Return True
                 End If
             End If
@@ -558,9 +557,9 @@ Namespace ManagerProcedureForms
             ' The first entry lists all active procedures with the filter a_done=0 and empty ids.
             ' Each procedure entry gets a "shortname: debtor" label and a filter on its procedure
             ' and debtor ids.
-            AMAState.CurrentProcedureList.Add(New LicenseRecord("Все активные процедуры…", ManagerProcedureForms.AmaState.CurrentManagerId, Guid.Empty, Guid.Empty, Guid.Empty, " a_done=0 "))
+            AMAState.CurrentProcedureList.Add(New LicenseRecord("Все активные процедуры…", CreditorClaims.WorkspaceState.CurrentManagerId, Guid.Empty, Guid.Empty, Guid.Empty, " a_done=0 "))
             ' Closed procedures are excluded unless the show-closed setting is on.
-            Dim mpds As ManagerProcedureDS = ManagerProcedureBO.GetByManagerIdWithOpenFilter(ManagerProcedureForms.AmaState.CurrentManagerId, Not Settings.Instance.AManagerProcedureShowClosed, Nothing)
+            Dim mpds As ManagerProcedureDS = ManagerProcedureBO.GetByManagerIdWithOpenFilter(CreditorClaims.WorkspaceState.CurrentManagerId, Not Settings.Instance.AManagerProcedureShowClosed, Nothing)
             For Each mpRow As ManagerProcedureDS.ManagerProcedureRow In mpds.ManagerProcedure
                 AMAState.CurrentProcedureList.Add(New LicenseRecord(String.Format("{1}: {0}", mpRow.d_name, mpRow.p_shortname), mpRow.manager_id, mpRow.deptor_id, mpRow.procedure_id, mpRow.manproc_id, String.Format(" procedure_id='{0}' and deptor_id='{1}' ", mpRow.procedure_id, mpRow.deptor_id)))
             Next

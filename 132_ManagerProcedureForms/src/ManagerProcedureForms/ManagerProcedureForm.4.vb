@@ -31,7 +31,7 @@ Namespace ManagerProcedureForms
             Try
                 If Common.g_IsProPlus Then
                     Dim permissionCheckResult As Boolean = PermissionChecker.IsOperationAvailable(
-                        AmaState.CurrentManager, _projectGroup, GARTARO.Common.CS.AppCommands.ManagerProcedure.Update)
+                        WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.ManagerProcedure.Update)
                     If Not permissionCheckResult Then
                         Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
                         Me.DialogResult = DialogResult.None
@@ -70,7 +70,7 @@ Namespace ManagerProcedureForms
                 End If
                 ' A recovery conversion of a Register procedure is done entirely by MoveRItoUD and
                 ' returns early. None of the transaction, account or folder steps below run.
-                If _formMode = 3 AndAlso IsRecoveryMode AndAlso GetProcedureType(_procedureTypeId, Nothing) = DBCommon.ManagerProcedureType.Register Then
+                If _formMode = 3 AndAlso IsRecoveryMode AndAlso GetProcedureType(_procedureTypeId, Nothing) = DBCommon.ManagerProcedureType.DeceasedDebtor Then
                     Dim newProcedureId As Guid = Guid.Empty
                     Dim moveDao As New MoveRItoUD(DB.g_Connection)
                     Try
@@ -79,7 +79,7 @@ Namespace ManagerProcedureForms
                         ' The handler is attached only for the duration of the move and is
                         ' detached in Finally, even on failure.
                         AddHandler moveDao.RIFolderMoveFail, AddressOf ShowWarning
-                        moveDao.MoveProcedure(newProcedureId, moveRow, Common.g_IsProPlus, AmaState.CurrentManager.Id)
+                        moveDao.MoveProcedure(newProcedureId, moveRow, Common.g_IsProPlus, WorkspaceState.CurrentUser.Id)
                         Me.DialogResult = System.Windows.Forms.DialogResult.OK
                         ' An exception from this call also lands in the catch and resets
                         ' DialogResult to None.
@@ -94,7 +94,7 @@ Namespace ManagerProcedureForms
                 End If
                 ' FillProcedureRow runs first so that the folder path reflects the values entered
                 ' on the form. The move stops before starting if that folder already exists.
-                If _formMode = 3 AndAlso IsRecoveryMode AndAlso GetProcedureType(_procedureTypeId, Nothing) = DBCommon.ManagerProcedureType.Reorg Then
+                If _formMode = 3 AndAlso IsRecoveryMode AndAlso GetProcedureType(_procedureTypeId, Nothing) = DBCommon.ManagerProcedureType.DebtRestructuring Then
                     FillProcedureRow(procedureRow)
                     Dim managerFolderPath As String = FileStorageBO.GetProcedureFolderPath(procedureRow.manager_id, procedureRow.deptor_id, procedureRow.procedure_id, Nothing)
                     If Directory.Exists(managerFolderPath) Then
@@ -103,7 +103,7 @@ Namespace ManagerProcedureForms
                         Me.DialogResult = System.Windows.Forms.DialogResult.None
                         Exit Sub
                     End If
-                    ManagerProcedureBO.MoveRIToRD(_procedureDataSet, AmaState.CurrentManager, AddressOf ShowMoveFailWarning)
+                    ManagerProcedureBO.MoveRIToRD(_procedureDataSet, WorkspaceState.CurrentUser, AddressOf ShowMoveFailWarning)
                     Me.DialogResult = System.Windows.Forms.DialogResult.OK
                     SendProcedureStatistic(procedureRow.procedure_id)
                     Exit Sub
@@ -128,7 +128,7 @@ Namespace ManagerProcedureForms
                 ' accounts, related data and files copied below.
                 Dim oldProcedureId As Guid = _manProcId
                 If _formMode = 1 OrElse _formMode = 3 Then
-                    _manProcId = ManagerProcedureBO.Create(_procedureDataSet, AmaState.CurrentManager, transaction)
+                    _manProcId = ManagerProcedureBO.Create(_procedureDataSet, WorkspaceState.CurrentUser, transaction)
                     DataExchangeBO.CreateNew(_manProcId, transaction)
                     transaction.Commit()
                 Else
@@ -236,7 +236,7 @@ Namespace ManagerProcedureForms
                     SyncEfrsbDemand(procedureRow, DirectCast(wbPublishInfo.ObjectForScripting, PublishInfoTabExternal))
                     SyncCourtName(procedureRow)
                 End If
-                AmaState.CurrentManagerId = _managerId
+                WorkspaceState.CurrentManagerId = _managerId
                 Me.DialogResult = System.Windows.Forms.DialogResult.OK
                 HasUnsavedContinuation = False
                 If ManagerProcedurePropsRow IsNot Nothing AndAlso Not ManagerProcedurePropsRow.Ismanager_emailNull AndAlso Not String.IsNullOrEmpty(ManagerProcedurePropsRow.manager_email) Then
@@ -328,7 +328,7 @@ Namespace ManagerProcedureForms
 
             Dim newRow As ContactDS.ContactRow = contacts.Contact.NewContactRow
             newRow.contact_id = Guid.NewGuid
-            newRow.type_id = GetGuid(DBCommon.ContactType.oMainOrg)
+            newRow.type_id = GetGuid(DBCommon.ContactType.Bank)
             newRow.bank_bik = contact.BIK
             newRow.lastname = contact.Title
             ' The correspondent account is stored in the middlename field.

@@ -36,7 +36,7 @@ Namespace ManagerProcedureForms
             Try
                 Dim canSaveOperation As Boolean = True
                 If Common.g_IsProPlus Then
-                    canSaveOperation = PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonEmployer.Update)
+                    canSaveOperation = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Update)
                     If Not canSaveOperation Then
                         Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
                         Return
@@ -104,7 +104,7 @@ Namespace ManagerProcedureForms
                 ' The move from OppKredOtch to TDeptor is done in memory on the current row and
                 ' tabs, without BO.ManagerProcedureBO.Move. Every other move goes through Move and
                 ' takes the row it returns.
-                If moveData.CurrentProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.OppKredOtch) AndAlso moveData.NewProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.TDeptor) Then
+                If moveData.CurrentProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) AndAlso moveData.NewProcedureType.TypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
                     _procedureTypeId = moveData.NewProcedureType.TypeId
                     _procedureRow.procedure_id = moveData.NewProcedureType.TypeId
                     Dim procDs As ProcedureDS
@@ -127,9 +127,9 @@ Namespace ManagerProcedureForms
                     Dim deptorRow As DeptorDS.DeptorRow = deptorDs.Deptor(0)
                     ' In this branch _procedureTypeId was just set to TDeptor, so only the
                     ' empty-name test decides.
-                    If (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.OppKredOtch) OrElse
-                        _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.TDeptor) OrElse
-                        _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AssetInspection)) AndAlso
+                    If (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+                        _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                        _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)) AndAlso
                     (String.IsNullOrEmpty(deptorRow.last_name) OrElse String.IsNullOrEmpty(deptorRow.first_name) OrElse
                     String.IsNullOrEmpty(deptorRow.middle_name)) Then
                         ' Splits on each single whitespace character into at most three parts, so
@@ -159,16 +159,16 @@ Namespace ManagerProcedureForms
 
                     ' Measures are kept only for the move from OppKredOtch to AssetInspection.
                     ' Every other move clears them.
-                    If _previousProcedureTypeId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.OppKredOtch) _
-                        OrElse _procedureTypeId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.AssetInspection) Then
+                    If _previousProcedureTypeId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) _
+                        OrElse _procedureTypeId <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                         _measureItems.Clear()
                     End If
 
                     Dim deptorDs As DeptorDS = BO.DeptorBO.GetById(_deptorId)
                     Dim deptorRow As DeptorDS.DeptorRow = deptorDs.Deptor(0)
-                    If (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.OppKredOtch) OrElse
-                            _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.TDeptor) OrElse
-                            _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AssetInspection)) AndAlso
+                    If (_procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse
+                            _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse
+                            _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)) AndAlso
                         (String.IsNullOrEmpty(deptorRow.last_name) OrElse
                          String.IsNullOrEmpty(deptorRow.first_name) OrElse
                          String.IsNullOrEmpty(deptorRow.middle_name)) Then
@@ -193,7 +193,7 @@ Namespace ManagerProcedureForms
 
                 ' Runs after either branch. By default Newtonsoft ignores JSON members that
                 ' DebtorPhysicalModel does not map, so those members are not written back.
-                If _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AssetInspection) Then
+                If _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                     Dim ds = BO.DeptorBO.GetById(_deptorId)
                     Dim row As DeptorDS.DeptorRow = ds.Deptor(0)
                     Dim model As DebtorPhysicalModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(row.json)
@@ -210,7 +210,7 @@ Namespace ManagerProcedureForms
             Try
                 Dim canSaveOperation As Boolean = True
                 If Common.g_IsProPlus Then
-                    canSaveOperation = PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonLeader.Update)
+                    canSaveOperation = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonLeader.Update)
                     If Not canSaveOperation Then
                         Alert.Warning(Me, PermissionChecker.NotEnoughLeaderAccessLevel)
                         Return
@@ -272,7 +272,7 @@ Namespace ManagerProcedureForms
         Public Sub DeleteProcedure() Implements IManagerProcedureForm.DeleteProcedure
             Try
                 If Common.g_IsProPlus Then
-                    Dim IsOperationAvailable As Boolean = PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.ManagerProcedure.Delete)
+                    Dim IsOperationAvailable As Boolean = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.ManagerProcedure.Delete)
                     If Not IsOperationAvailable Then
                         Alert.Warning(Me, "Доступ запрещен. Удалить процедуру может только суперпользователь или руководитель данной процедуры.")
                         ' None keeps a modal form from closing on a refused delete.
@@ -302,7 +302,7 @@ Namespace ManagerProcedureForms
                     EfrsbDemandController.DeleteAllByManProcId(Me.ManProcId, DB.g_Connection, Nothing)
                     CurrentAction = ProcedureNotice.ProcedureDelete
                     HasUnsavedContinuation = False
-                    LogsController.RecordNewLogInfo(_manProcId, AmaState.CurrentManager.Id, ActionType.Delete, SectionType.ManagerProcInfo, comment, "ManagerProcedure", _manProcId)
+                    LogsController.RecordNewLogInfo(_manProcId, WorkspaceState.CurrentUser.Id, ActionType.Delete, SectionType.ManagerProcInfo, comment, "ManagerProcedure", _manProcId)
 
                     Me.Close()
                 Catch ex As IOException
@@ -313,7 +313,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Function BuildDeleteLogMessage() As String
-            Return String.Format("Процедура {0}, {1} удалена пользователем {2}", Me.ManagerProcedurePropsRow.d_name, Me.ManagerProcedurePropsRow.p_shortname, AmaState.CurrentManager.Login)
+            Return String.Format("Процедура {0}, {1} удалена пользователем {2}", Me.ManagerProcedurePropsRow.d_name, Me.ManagerProcedurePropsRow.p_shortname, WorkspaceState.CurrentUser.Login)
         End Function
 
 #End Region
@@ -445,7 +445,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
             Try
                 Dim canSaveOperation As Boolean = True
                 If Common.g_IsProPlus Then
-                    canSaveOperation = PermissionChecker.IsOperationAvailable(AmaState.CurrentManager, _projectGroup, AppCommands.CommonEmployer.Create)
+                    canSaveOperation = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Create)
                     If Not canSaveOperation Then
                         Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
                         Return
@@ -564,7 +564,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
             lstAppeals.Items.Clear()
 
             ' Article and consideration date are shown only for non-physical procedures.
-            Dim isInbAm As Boolean = Not DBCommon.IsPhysical(ProcedureId)
+            Dim isInbAm As Boolean = Not DBCommon.ProcedureForPhysical(ProcedureId)
 
             For Each appeal As AppealItem In _appealItems
                 Dim appealName As String = String.Empty

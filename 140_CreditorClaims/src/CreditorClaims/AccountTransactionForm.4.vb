@@ -61,8 +61,8 @@ Partial Public Class AccountTransactionForm
 
          ' Income in these three procedure groups is also left out of the AU report, so the
          ' tooltip says so.
-         If (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PCreditor)) OrElse (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.SZ)) OrElse
-            (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PDebtor)) Then
+         If (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)) OrElse (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) OrElse
+            (procGroup = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
             ttHelp.SetToolTip(pbConfirmedHelp, "Неподтвержденные записи доходов не учитываются " & vbCrLf & "в отчете АУ и в отчете об использовании денежных средств")
          Else
             ttHelp.SetToolTip(pbConfirmedHelp, "Неподтвержденные записи доходов не учитываются " & vbCrLf & "в отчете об использовании денежных средств")
@@ -407,7 +407,7 @@ Partial Public Class AccountTransactionForm
             row.a_address2 = postRussia.addressf
             row.region2 = postRussia.region
 
-            row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Entrepreneur)
+            row.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
 
             bestDs.Contact.AddContactRow(row)
             _contactId = row.contact_id
@@ -455,7 +455,7 @@ Partial Public Class AccountTransactionForm
       postContact.city = postRussia.city
       postContact.city2 = postRussia.city
 
-      postContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Entrepreneur)
+      postContact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
 
       bases.Contact.AddContactRow(postContact)
 

@@ -154,7 +154,7 @@ Public Class AccountingAllController2
                 Me.EditTransfer(transactionId)
             ' Loss rows open the account dialog instead of a transaction form, and refresh
             ' whatever the dialog returns. Other types not listed here do nothing.
-            Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Loss
+            Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Correction
                 Dim accountId As Guid = Me.AMAState.CurrentRow("account_id")
                 Dim accountForm As New AccountGroupForm2(accountId, Me.AMAState.ManProcId)
                 accountForm.ShowDialog()
@@ -619,7 +619,7 @@ Public Class AccountingAllController2
                 If exportForm.exportExcelModel.ExportType = "0" Then
                     MyBase.DoCommand("GridReport")
                 Else
-                    CType(CObj(OBVEVO.UIBase.AMABaseController.Instance), IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.messages_income_expenses_where_child, Nothing)
+                    CType(CObj(OBVEVO.UIBase.AMABaseController.Instance), MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.messages_income_expenses_where_child, Nothing)
                     Dim excelTable As GARTARO.Data.CS.Documents.ExportExcel.TransactionExcelTable = New GARTARO.Data.CS.Documents.ExportExcel.TransactionExcelTable(WorkspaceState.CurrentManagerId, exportForm.exportExcelModel)
                     Dim exportController As GARTARO.Data.CS.Documents.ExportExcel.ExportExcelController = New GARTARO.Data.CS.Documents.ExportExcel.ExportExcelController(Me.AMAState.MainForm, excelTable)
                     Dim progressForm As New OBVEVO.Common.FormProgress("Генерация документа", exportController)

@@ -153,7 +153,7 @@ Partial Public Class ActionDocumentForm
                 Return Nothing
             Else
                 ' Non-outgoing types end here with no record and no message.
-                If mailType = DBCommon.MailTypeEnum.Исходящее Then
+                If mailType = DBCommon.MailTypeEnum.MailOut Then
                     ' The selected document's id is passed as the template id and compared with
                     ' template GUIDs in CreateMailOutRecord. With eEfrsbSetting the user must
                     ' confirm the record in MailOutForm.
@@ -176,10 +176,10 @@ Partial Public Class ActionDocumentForm
         Dim selectedDoc As DocumentDS.DocumentRow = GetSelectedDocument
         If selectedDoc IsNot Nothing Then
             If selectedDoc.Ismail_typeNull Then
-                mailType = DBCommon.MailTypeEnum.Исходящее
+                mailType = DBCommon.MailTypeEnum.MailOut
             Else
                 mailType = CInt(selectedDoc.mail_type)
-                If mailType = DBCommon.MailTypeEnum.Неопределено Then mailType = DBCommon.MailTypeEnum.Исходящее
+                If mailType = DBCommon.MailTypeEnum.Undefined Then mailType = DBCommon.MailTypeEnum.MailOut
             End If
 
             Return
@@ -273,8 +273,8 @@ Partial Public Class ActionDocumentForm
         SendDatamartStatistic(DMStatisticSections.CreateServiceDocument)
     End Sub
 
-    Private Shared Sub SendDatamartStatistic(section As DMStatisticSections)
-        Dim controller As IAmaController = TryCast(AMABaseController.Instance, IAmaController)
+    Private Shared Sub SendDatamartStatistic(section As Interop.Datamart.DMStatisticSections)
+        Dim controller As MainController = TryCast(AMABaseController.Instance, MainController)
         If controller IsNot Nothing Then
             controller.DoSendStatisticToDatamart(section, Nothing)
         End If
@@ -284,7 +284,7 @@ Partial Public Class ActionDocumentForm
 
         ' Only for the two court-application procedure types: if filtered parameters exist and the
         ' next session date is empty, the user is asked for it.
-        If _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BankruptcyApplicationCourts)) OrElse _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ApplicationCourtsForInsolvent)) Then
+        If _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) OrElse _procedureId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
             If HasFilteredProps AndAlso ProcedureCache.ManagerProcedure(0).Isnext_session_dateNull Then
                 Dim nextSessionWindow As New FormEntryData(ProcedureCache.ManagerProcedure(0).procedure_start, ProcedureCache.ManagerProcedure(0).manproc_id)
                 nextSessionWindow.ShowDialog()
@@ -334,31 +334,31 @@ Partial Public Class ActionDocumentForm
             End If
 
             If IsCurrentItemInGroupFive() Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestRequestForDeposit, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestRequestForDeposit, Nothing)
             End If
 
             If IsCurrentItemInGroupSix() Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestRequest, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestRequest, Nothing)
             End If
 
             If IsCurrentItemInGroupOne() Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestDebtorReestrUpdateRequest, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestDebtorReestrUpdateRequest, Nothing)
             End If
 
             If IsCurrentItemInGroupTwo() Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestCommitteeCreditorsApplication, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestCommitteeCreditorsApplication, Nothing)
             End If
 
             If IsCurrentItemInGroupThree() Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentApplicationRequestLiquidationDone, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentApplicationRequestLiquidationDone, Nothing)
             End If
 
             If _isReportReady Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentTechnicalReport, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentTechnicalReport, Nothing)
             End If
 
             If _emailChanged Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentOperationalReport, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentOperationalReport, Nothing)
             End If
 
             If HasPropsOne Then
@@ -374,8 +374,8 @@ Partial Public Class ActionDocumentForm
             End If
 
             If IsCurrentItemInGroupFour() Then
-                ReportWarnings.ShowTransferWarning(Me)
-                ReportWarnings.ShowInitialSaldoWarning(False, Me)
+                ReportWarningDialogs.ShowTransferSumsWarning(Me)
+                ReportWarningDialogs.ShowInitialSaldoWarning(False, Me)
             End If
 
             If IsIoManagerProcedure() AndAlso Settings.Instance.ShowWarningFromManagerIO Then

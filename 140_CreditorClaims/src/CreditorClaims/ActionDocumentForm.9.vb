@@ -95,7 +95,7 @@ Partial Public Class ActionDocumentForm
                             dr = DeptorBO.GetById(AMAState.DebtorID).Deptor(0)
                             If Not dr.IsogrnNull AndAlso dr.ogrn.Length = 15 Then isOGRN = True
                         Else
-                            isOGRNIP = managProc.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.КонкурсноеПроизводство)
+                            isOGRNIP = managProc.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                         End If
                         rowParam1.value = InquiryTextBuilder.BuildInquiryText(CInt(_mailOutRecord.type_request), declarationDate, AMAState.IsPhysicalDeptor, isOGRN, isOGRNIP)
                     End If
@@ -167,7 +167,7 @@ Partial Public Class ActionDocumentForm
                     False, "",
                     _contextObjectId)
 
-                Dim sm As IAmaController = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController)
+                Dim sm As MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
                 sm.DoSendStatisticToDatamart(DMStatisticSections.РД_ОткрытьДокументИзАрхиваДокументов, Nothing)
                 Dim days As Long = GetArchiveAgeDays(genID)
 

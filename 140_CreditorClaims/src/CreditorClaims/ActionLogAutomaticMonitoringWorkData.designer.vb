@@ -7,7 +7,7 @@ Public Class SectionNavigator
     Friend ProcedureForm As ActionTemplateForm = Nothing
     Friend ProcedureDialog As TemplateListForm = Nothing
 
-    Public Controller As IAmaController
+    Public Controller As MainController
 
     Public Shared ReadOnly Property Instance() As SectionNavigator
         Get
@@ -18,7 +18,7 @@ Public Class SectionNavigator
     Public Sub New()
     End Sub
 
-    Public Sub SetController(ByVal amaController As IAmaController)
+    Public Sub SetController(ByVal amaController As MainController)
 
         If TypeOf amaController.View Is MainForm2 Then
             Me.Controller = amaController
@@ -31,7 +31,7 @@ Public Class SectionNavigator
     ''' </summary>
     Public Sub NavigateToSection()
 
-        Dim state As WorkspaceState = CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState
+        Dim state As WorkspaceState = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
         Dim templateState As TemplateState2 = TryCast(state, TemplateState2)
 
         If TypeOf (templateState) Is TemplateState2 Then
@@ -89,8 +89,8 @@ Public Class SectionNavigator
                 Case "MassaSection"
 
                     Dim dsType As OBVEVO.Data.ManagerProcedureDS = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(state.ManProcId)
-                    If dsType.ManagerProcedure.Count > 0 AndAlso (dsType.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ConcursProductionInner)) OrElse dsType.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ConcursProductionInner)) OrElse _
-                        dsType.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ConcursProduction)) OrElse dsType.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ConcursProduction))) Then
+                    If dsType.ManagerProcedure.Count > 0 AndAlso (dsType.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)) OrElse dsType.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)) OrElse _
+                        dsType.ManagerProcedure(0).procedure_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization)) OrElse dsType.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization))) Then
                         PersonalItemController.CreateInstance(Controller.View)
                     Else
                         EstateController.Initialize(Controller.View)

@@ -13,7 +13,7 @@ Public Class AdditionalAgreementForm
 
     Protected ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return DirectCast(AMABaseController.Instance, IAmaController).AMAState
+            Return DirectCast(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -396,7 +396,7 @@ Public Class AdditionalAgreementForm
         AMAState.CurrentSection = "RegistryClaimCurSection"
         AMABaseController.Instance.DoCommand("Refresh")
 
-        Dim grid As GridControl = DirectCast(AMABaseController.Instance, IAmaController).AMAState.ContentView.ContentViewState.GridControl.Grid
+        Dim grid As GridControl = DirectCast(AMABaseController.Instance, MainController).AMAState.ContentView.ContentViewState.GridControl.Grid
         grid.SelectedRows.Clear()
         ' Rows are matched by name, sum and date. Claims equal in all three resolve to the same
         ' first row.
@@ -808,7 +808,7 @@ Public Class AdditionalAgreementForm
         Dim contractPayType As DBCommon.PaymentType
         If cmbPaymentType Is Nothing Then Return
         If [Enum].TryParse(cmbPaymentType.SelectedIndex, contractPayType) Then
-            Dim isVisible = (contractPayType <> DBCommon.PaymentType.InAccordanceWithExecutedWork_ByAct)
+            Dim isVisible = (contractPayType <> DBCommon.PaymentType.FromCompletedWork)
             lblAmount.Visible = isVisible
             txtSalary.Visible = isVisible
             lblAmountRub.Visible = isVisible

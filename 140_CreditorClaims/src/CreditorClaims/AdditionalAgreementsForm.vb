@@ -103,7 +103,7 @@ Public Class AdditionalAgreementsForm
 
             ' The stronger warning appears only when current claims are created and the payment
             ' type is TimeList.
-            If (contractInfo.PaymentType = DBCommon.PaymentTypeName(DBCommon.PaymentType.TimeList)) Then
+            If (contractInfo.PaymentType = DBCommon.PaymentTypeName(DBCommon.PaymentType.FromServicesRendered)) Then
 
                 message = "Для данного соглашения созданы текущие требования. При удалении соглашения, потребуется удалить текущие требования вручную. Удалить соглашение?"
             End If
@@ -185,7 +185,7 @@ Public Class AdditionalAgreementsForm
             Else
                 Me._agreementsJson = String.Empty
             End If
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.AdditionalContractInfo, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.AdditionalContractInfo, Nothing)
             Me.Close()
         Catch ex As Exception
 

@@ -46,8 +46,8 @@ Namespace CreditorClaims
 		Public Sub OpenEfrsbDocument()
 			Dim doc_id As Guid = Guid.Empty
 			Dim action_id As Guid = Guid.Empty
-			Dim managerProcedureDS = BO.ManagerProcedureBO.GetByManProcId(DirectCast(Me, IAmaController).AMAState.ManProcId)
-			Dim procedure_id = DirectCast(Me, IAmaController).AMAState.ProcedureID
+			Dim managerProcedureDS = BO.ManagerProcedureBO.GetByManProcId(DirectCast(Me, MainController).AMAState.ManProcId)
+			Dim procedure_id = DirectCast(Me, MainController).AMAState.ProcedureID
 			' A stored parent procedure type takes precedence, so a child procedure uses its
 			' parent's notice document.
 			If managerProcedureDS.ManagerProcedure.Count > 0 AndAlso Not managerProcedureDS.ManagerProcedure(0).Isp_parent_idNull Then
@@ -58,31 +58,31 @@ Namespace CreditorClaims
 			Dim doc_t As ActionDocumentDS
 			'исходя из типа ПБ проверяем по базе наличие уведомления о размещении сообщения
 			Select Case procedure_id
-				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБКонтрольПередачиИмущества), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБКонкурсноеПроизводство)
+				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)
 					If a.IsAbsentee Then
 						doc_id = New Guid("00002916-0000-0000-0000-000000000000")
 					Else
 						doc_id = New Guid("00002915-0000-0000-0000-000000000000")
 					End If
-				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБНаблюдение), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБПодготовкаКРМ)
+				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
 					If a.IsAbsentee Then
 						doc_id = New Guid("00002914-0000-0000-0000-000000000000")
 					Else
 						doc_id = New Guid("00002913-0000-0000-0000-000000000000")
 					End If
-				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБВзыскание), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБРеализацияИмущества)
+				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
 					If a.IsAbsentee Then
 						doc_id = New Guid("0000291A-0000-0000-0000-000000000000")
 					Else
 						doc_id = New Guid("00002919-0000-0000-0000-000000000000")
 					End If
-				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБВнешнееУправление), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБФинансовоеОздоровление)
+				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
 					If a.IsAbsentee Then
 						doc_id = New Guid("00002918-0000-0000-0000-000000000000")
 					Else
 						doc_id = New Guid("00002917-0000-0000-0000-000000000000")
 					End If
-				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБРеструктуризацияДолгов)
+				Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
 					If a.IsAbsentee Then
 						doc_id = New Guid("0000291c-0000-0000-0000-000000000000")
 					Else
@@ -91,7 +91,7 @@ Namespace CreditorClaims
 			End Select
 
 			' The lookup uses AMAState.ProcedureID, not the procedure_id chosen above.
-			doc_t = BO.ActionDocumentBO.GetByDocumentAndProcedure(DirectCast(Me, IAmaController).AMAState.ProcedureID, doc_id)
+			doc_t = BO.ActionDocumentBO.GetByDocumentAndProcedure(DirectCast(Me, MainController).AMAState.ProcedureID, doc_id)
 
 			' No linked document means the procedure uses the old edition of the law; the user is
 			' told and nothing opens.
@@ -99,13 +99,13 @@ Namespace CreditorClaims
 				Dim procedureName As String = String.Empty
 
 				Select Case managerProcedureDS.ManagerProcedure(0).p_parent_id
-					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБВзыскание)
+					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor)
 						procedureName = "ОДс - старая редакция"
-					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБКонкурсноеПроизводство)
+					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)
 						procedureName = "КПс - старая редакция"
-					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБНаблюдение)
+					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)
 						procedureName = "Нс - старая редакция"
-					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБВнешнееУправление)
+					Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)
 						procedureName = "ВУс - старая редакция"
 				End Select
 
@@ -122,12 +122,12 @@ Namespace CreditorClaims
 				'сохранена не дата предыдущего собрания
 				'пробег по собраниям с одинаковой датой приводит к сбоям в поиске нужного собрания
 				If GetCurrentAssemblyDate(Me.AssemblyType) <> a.AssemblyDate Then
-					BO.ManagerProcedureBO.SetCurrentAssemblyDate(WorkspaceState.CurrentManagerId, DirectCast(Me, IAmaController).AMAState.ProcedureID, DirectCast(Me, IAmaController).AMAState.DebtorID, a.AssemblyDate, False)
+					BO.ManagerProcedureBO.SetCurrentAssemblyDate(WorkspaceState.CurrentManagerId, DirectCast(Me, MainController).AMAState.ProcedureID, DirectCast(Me, MainController).AMAState.DebtorID, a.AssemblyDate, False)
 					'обновляем идентификатор собрания в зависимости от орграна, созывающего собрание
-					BO.ManagerProcedureBO.SetCurrentAssemblyIdByType(WorkspaceState.CurrentManagerId, DirectCast(Me, IAmaController).AMAState.ProcedureID, DirectCast(Me, IAmaController).AMAState.DebtorID, a.AssemblyID, Me.AssemblyType)
+					BO.ManagerProcedureBO.SetCurrentAssemblyIdByType(WorkspaceState.CurrentManagerId, DirectCast(Me, MainController).AMAState.ProcedureID, DirectCast(Me, MainController).AMAState.DebtorID, a.AssemblyID, Me.AssemblyType)
 				End If
 				' Modal dialog owned by the current view.
-				Dim dms As ActionDocumentForm = New ActionDocumentForm(DirectCast(Me, IAmaController).AMAState.ManProcId, dod.action_id, dod.document_id, CType(Me.View, Form), True, Guid.Empty, Nothing, "")
+				Dim dms As ActionDocumentForm = New ActionDocumentForm(DirectCast(Me, MainController).AMAState.ManProcId, dod.action_id, dod.document_id, CType(Me.View, Form), True, Guid.Empty, Nothing, "")
 				dms.ShowDialog(CType(Me.View, Form))
 
 			End If
@@ -154,7 +154,7 @@ Namespace CreditorClaims
 			Dim PrintMembers = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PrintMemberInfo())(ProcedureMembers)
 			' IDs are collected group by group, so the result keeps the grouped order.
 			Dim groupedMembers = PrintMembers.GroupBy(Function(x) x.RoleName)
-			Dim managerProcedure = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(DirectCast(Me, IAmaController).AMAState.ManProcId).ManagerProcedure(0)
+			Dim managerProcedure = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(DirectCast(Me, MainController).AMAState.ManProcId).ManagerProcedure(0)
 			Dim manager = OBVEVO.Data.BO.ManagerBO.GetById(managerProcedure.manager_id).Manager(0)
 			Dim memberIdList As New List(Of Guid)
 			For Each groupedMember In groupedMembers
@@ -201,7 +201,7 @@ Namespace CreditorClaims
 							fio = If(String.IsNullOrEmpty(contactRow.shortname), contactRow.lastname, contactRow.shortname)
 						End If
 						Dim address As String = String.Empty
-						Dim deptorDS As DeptorDS.DeptorRow = DeptorBO.GetById(DirectCast(Me, IAmaController).AMAState.DebtorID).Deptor(0)
+						Dim deptorDS As DeptorDS.DeptorRow = DeptorBO.GetById(DirectCast(Me, MainController).AMAState.DebtorID).Deptor(0)
 
 						' For the debtor themselves the residential address comes first, for
 						' everyone else the postal address, each falling back to the other.
@@ -244,7 +244,7 @@ Namespace CreditorClaims
 						Dim haveVote As Boolean = False
 
 						If contactRow.ContactTypeName = "Физическое лицо" AndAlso DeptorBO.IsPhysical(deptorDS) Then
-							Dim DeptorFio = DeptorBO.GetDeptorName(DirectCast(Me, IAmaController).AMAState.DebtorID, Nothing, Nothing)
+							Dim DeptorFio = DeptorBO.GetDeptorName(DirectCast(Me, MainController).AMAState.DebtorID, Nothing, Nothing)
 							Dim DeptorINN = deptorDS.inn
 							' The debtor listed as a participant gets no vote; double spaces are
 							' collapsed before the name comparison.
@@ -273,13 +273,13 @@ Namespace CreditorClaims
 
 									' The parent procedure type decides the voting rule; with no
 									' parent, the procedure's own ID is compared instead.
-									Dim assemblyId As Guid = ManagerProcedureBO.DefineParentId(DirectCast(Me, IAmaController).AMAState.ProcedureID)
+									Dim assemblyId As Guid = ManagerProcedureBO.DefineParentId(DirectCast(Me, MainController).AMAState.ProcedureID)
 
 									If assemblyId.Equals(Guid.Empty) Then
-										assemblyId = DirectCast(Me, IAmaController).AMAState.ProcedureID
+										assemblyId = DirectCast(Me, MainController).AMAState.ProcedureID
 									End If
 
-									If assemblyId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБРеструктуризацияДолгов)) Then
+									If assemblyId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
 										' And binds tighter than Or here, so this is (no claim
 										' sum, no pledge sum and not VoteNotAllClaims) or CanVote.
 										' Example: ClaimSum 0, ClaimPawnSum 0, VoteNotAllClaims
@@ -321,13 +321,13 @@ Namespace CreditorClaims
 								Else
 
 
-									Dim assemblyId As Guid = ManagerProcedureBO.DefineParentId(DirectCast(Me, IAmaController).AMAState.ProcedureID)
+									Dim assemblyId As Guid = ManagerProcedureBO.DefineParentId(DirectCast(Me, MainController).AMAState.ProcedureID)
 
 									If assemblyId.Equals(Guid.Empty) Then
-										assemblyId = DirectCast(Me, IAmaController).AMAState.ProcedureID
+										assemblyId = DirectCast(Me, MainController).AMAState.ProcedureID
 									End If
 
-									If assemblyId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ПБРеструктуризацияДолгов)) Then
+									If assemblyId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then
 										' Same precedence as the physical-person branch: (zero
 										' claim, zero pledge, not VoteNotAllClaims) or CanVote.
 										haveVote = participant.ClaimSum = 0 AndAlso participant.ClaimPawnSum = 0 AndAlso Not participant.VoteNotAllClaims OrElse participant.CanVote
@@ -383,7 +383,7 @@ Namespace CreditorClaims
 		''' <param name="troller">путь для сохранения файла</param>
 		''' <returns>пусть до сохраненного файла</returns>
 		Public Function SaveNotificationFile(ueInfoText As String, cal_group_title As String, model As ModelForGenerateNotificationInPDF, participant As ModelMeetingParticipantForMeetingNotification, Optional ByVal troller As String = Nothing, Optional ByRef eEfrsbSetting As Boolean = True) As String
-			Dim deptorDS As DeptorDS.DeptorRow = DeptorBO.GetById(DirectCast(Me, IAmaController).AMAState.DebtorID).Deptor(0)
+			Dim deptorDS As DeptorDS.DeptorRow = DeptorBO.GetById(DirectCast(Me, MainController).AMAState.DebtorID).Deptor(0)
 
 			Dim path_to_html As String = String.Empty
 			Dim path_to_doc As String = String.Empty

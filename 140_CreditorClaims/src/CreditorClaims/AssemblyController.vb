@@ -238,7 +238,7 @@ Partial Public Class AssemblyController
             If json <> assemblyAdapter.InitiatorsJson Then
                 If assembly.Initiators.Any(Function(el) el.IsEmployee) Then
 
-                    CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ClaimCreditors2, Nothing)
+                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ClaimCreditors2, Nothing)
 
                 End If
 
@@ -361,7 +361,7 @@ Partial Public Class AssemblyController
 
         ' The statistic is sent before parsing, so it is recorded even when the update fails or
         ' throws.
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.claim_reestr517, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.claim_reestr517, Nothing)
 
         Dim repController As New CreditorRepresentativeController(g_Connection)
 
@@ -386,7 +386,7 @@ Partial Public Class AssemblyController
 
             If assembly.Initiators.Any(Function(el) el.IsEmployee) Then
 
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ClaimCreditors2, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ClaimCreditors2, Nothing)
 
             End If
 
@@ -402,7 +402,7 @@ Partial Public Class AssemblyController
 
         If assembly.IsRepeatedMeeting Then
 
-            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Meeting_CommitteeCreditors4, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Meeting_CommitteeCreditors4, Nothing)
 
         End If
 
@@ -569,9 +569,9 @@ Partial Public Class AssemblyController
             Return
         End If
 
-        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.sam_extend)
-        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.liquidation)
-        Dim imcomplete As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.imcomplite)
+        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
+        Dim imcomplete As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim essentialQuestions As IEnumerable(Of String) =
             eEfrsbSetting.Questions.MainQuestions.Select(Function(el) el.Text)
@@ -596,9 +596,9 @@ Partial Public Class AssemblyController
         If AssemblyType <> AssemblyType.Assembly Then
             Return False
         End If
-        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.sam_extend)
-        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.liquidation)
-        Dim imcomplite As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.imcomplite)
+        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
+        Dim imcomplite As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim arrSam = New Guid() {extend, liquidation, imcomplite}
         If Not arrSam.Contains(activeSamId) Then
@@ -660,9 +660,9 @@ Partial Public Class AssemblyController
             Return
         End If
 
-        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.sam_extend)
-        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.liquidation)
-        Dim imcomplite As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.imcomplite)
+        Dim extend As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim liquidation As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
+        Dim imcomplite As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim newValue As Boolean = False
         If (activeSamId = extend) Then

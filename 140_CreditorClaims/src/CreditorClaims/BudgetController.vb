@@ -68,7 +68,7 @@ Public Class BudgetController
             Case "DClick", "BEnter", "Settings"
                 ' Settings open only on projected or real expense rows. A superuser may open any
                 ' such row; other users may open only custom items.
-                If (ParentControl.State(BudgetItemExpense.ProjectedExpense) OrElse ParentControl.State(BudgetItemExpense.RealExpense)) Then
+                If (ParentControl.State(BudgetItemExpense.Income) OrElse ParentControl.State(BudgetItemExpense.Outcome)) Then
                     If WorkspaceState.IsSuperuser Then
                         Return True
                     End If
@@ -114,7 +114,7 @@ Public Class BudgetController
                     Case "DClick", "BEnter", "Settings"
                         ' "E" is passed for projected expense items and "I" for all others.
                         Dim item_type As String = "I"
-                        If DirectCast(ParentControl.State, BudgetItemState).CurrentBudgetItem._expense = BudgetItemExpense.ProjectedExpense Then
+                        If DirectCast(ParentControl.State, BudgetItemState).CurrentBudgetItem._expense = BudgetItemExpense.Income Then
                             item_type = "E"
                         End If
                         EditBudgetItemVersions(False, item_type)
@@ -130,7 +130,7 @@ Public Class BudgetController
                         PrintBudget()
                     Case "CreateItem", "BInsert"
                         Dim item_type As String = "I"
-                        If DirectCast(ParentControl.State, BudgetItemState).CurrentBudgetItem._expense = BudgetItemExpense.ProjectedExpense Then
+                        If DirectCast(ParentControl.State, BudgetItemState).CurrentBudgetItem._expense = BudgetItemExpense.Income Then
                             item_type = "E"
                         End If
                         EditBudgetItemVersions(True, item_type)
@@ -150,7 +150,7 @@ Public Class BudgetController
                         IsCalc = True
 
                         CalcThread.RunWorkerAsync()
-                        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dsfmCalcBudget, Nothing)
+                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dsfmCalcBudget, Nothing)
                     ' This command only applies the summary totals. The full item recalculation
                     ' runs only through CalcRealExpense on the worker thread.
                     Case "ReCalcSumm"
@@ -169,7 +169,7 @@ Public Class BudgetController
     Private Sub EditBudgetItemVersions(ByVal viewDialog As Boolean, ByVal item_type As String)
         Dim non_custom As Boolean = False
         ' If the item type is not found, the procedure ID from AMAState is used instead.
-        Dim personal_card_id As Guid = (DirectCast(AMABaseController.Instance, IAmaController)).AMAState.ProcedureID
+        Dim personal_card_id As Guid = (DirectCast(AMABaseController.Instance, MainController)).AMAState.ProcedureID
         Dim ds As BudgetItemTypeDS = BudgetItemTypeBO.GetById(ParentControl.State.CurrentBudgetItem.itemtype_id)
         If ds.BudgetItemType.Count > 0 Then
             ' non_custom is taken from the item type only when viewDialog is False. When
@@ -326,13 +326,13 @@ Public Class BudgetController
     ''' </summary>
     Public Function CalcExpenseTotal(ByVal type As BudgetItemExpense, ByVal budget_id As Guid) As Decimal
         Select Case type
-            Case BudgetItemExpense.ProjectedExpense
+            Case BudgetItemExpense.Income
                 With New AccountTransactionBO.OutcomeCalculator(ParentControl.State.ManagerProcedureCache.ManagerProcedure(0).manproc_id)
                     Dim Sum As Decimal = .CalcTotalAtDateForCategory(Util.ParseDate(ParentControl.mtbDateModif.Text, Util.DateFormat.ShortDate), budget_id)
                     Return Sum
                 End With
 
-            Case BudgetItemExpense.RealExpense
+            Case BudgetItemExpense.Outcome
                 With New AccountTransactionBO.IncomeCalculator(ParentControl.State.ManagerProcedureCache.ManagerProcedure(0).manproc_id)
                     Dim Sum As Decimal = .CalcTotalAtDateForCategory(Util.ParseDate(ParentControl.mtbDateModif.Text, Util.DateFormat.ShortDate), budget_id)
                     Return Sum
@@ -345,14 +345,14 @@ Public Class BudgetController
 
     Public Function CalcExpenseByCategory(ByVal groupTitle As String, ByVal expense As BudgetItemExpense, ByVal budget_id As Guid) As Decimal
         Select Case expense
-            Case BudgetItemExpense.ProjectedExpense
+            Case BudgetItemExpense.Income
                 With New OutsourceVolumeCalculator(ParentControl.State.ManagerProcedureCache.ManagerProcedure(0))
                     ' Outsourcing volume is counted with no upper date limit, but is bounded by
                     ' the end date field.
                     Return .CalcTotalAtDateForCategory(Date.MaxValue, budget_id, Util.ParseDate(ParentControl.txtDateEnd.Text, Util.DateFormat.ShortDate), False)
                 End With
 
-            Case BudgetItemExpense.RealExpense
+            Case BudgetItemExpense.Outcome
                 ' Real expense is only computed for the debtor return group, as the sum of debtor
                 ' price balances. An empty list gives 0.
                 If DBCommon.ItemTypeName(BudgetItemType.Возврат_от_дебитора) = groupTitle Then

@@ -418,7 +418,7 @@ Partial Public Class ContactEditForm
 
         Dim row As ContactDS.ContactRow = BO.ContactBO.GetById(currentContactId, Nothing).Contact(0)
         Close()
-        Dim main As IAmaController = TryCast(AMABaseController.Instance, IAmaController)
+        Dim main As MainController = TryCast(AMABaseController.Instance, MainController)
         If main IsNot Nothing Then
             Dim inn As String = row.inn
             Dim ogrn As String = row.ogrn
@@ -426,7 +426,7 @@ Partial Public Class ContactEditForm
 
             ' For types other than RF whose INN is not 12 characters long, the web history type is
             ' the default.
-            If ContactCache.Contact(0).type_id <> GetGuid(ContactType.RF) AndAlso inn.Length <> 12 AndAlso inn.Length <> 12 Then
+            If ContactCache.Contact(0).type_id <> GetGuid(ContactType.Person) AndAlso inn.Length <> 12 AndAlso inn.Length <> 12 Then
                 defaultType = "AnalyticsRequestHistoryWEB"
             End If
 
@@ -565,7 +565,7 @@ Partial Public Class ContactEditForm
             End If
         End If
 
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Statistic_EGRULClick, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Statistic_EGRULClick, Nothing)
     End Sub
 
     ''' <summary>

@@ -261,7 +261,7 @@ Public Class ProcedureCreditorsGrid : Inherits ContactFilterBase
             ' the caller's value.
             If String.IsNullOrEmpty(row.lastname) Then eEfrsbSetting = True
             ExtractAddresses(contactData, row.post_index, row.region1, row.city, row.a_address, row.post_index2, row.region2, row.city2, row.a_address2)
-            row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.КредиторРегистр)
+            row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Company)
 
             ds.Contact.AddContactRow(row)
             ' The record is saved and logged first, so the dialog gets the id of a stored contact.
@@ -269,7 +269,7 @@ Public Class ProcedureCreditorsGrid : Inherits ContactFilterBase
             Data.BO.ContactBO.Create(ds, Nothing)
             ' The creation log takes the procedure id from the shared controller state, while the
             ' deletion log below uses this grid's ManProcId.
-            ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+            ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
             ' eEfrsb ends up equal to eEfrsbSetting: true if the caller asked for the dialog or
             ' the name came out empty.
             If eEfrsbSetting Then eEfrsb = eEfrsbSetting
@@ -369,7 +369,7 @@ Public Class RepresentativeCreditorsGrid : Inherits ContactFilterBase
             ' firstname from contactData, so the outcome depends on what NewContactRow puts in
             ' that field.
             If row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Person) OrElse
-                row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.КДолжникуАрбитражныйУправляющий) OrElse
+                row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Tax) OrElse
                 row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.SelfRegulatoryOrganization) Then
                 If String.IsNullOrEmpty(row.lastname) OrElse String.IsNullOrEmpty(row.firstname) Then eEfrsbSetting = True
             Else
@@ -377,7 +377,7 @@ Public Class RepresentativeCreditorsGrid : Inherits ContactFilterBase
             End If
             ds.Contact.AddContactRow(row)
             Data.BO.ContactBO.Create(ds, Nothing)
-            ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+            ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
             ' eEfrsb ends up equal to eEfrsbSetting after the name checks above.
             If eEfrsbSetting Then eEfrsb = eEfrsbSetting
             If troller AndAlso eEfrsb Then

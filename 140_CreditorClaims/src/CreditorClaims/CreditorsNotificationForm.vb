@@ -112,7 +112,7 @@ Partial Public Class CreditorsNotificationForm
 
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -509,7 +509,7 @@ Partial Public Class CreditorsNotificationForm
                 Progress.CloseP()
                 Me.Cursor = Cursors.Default
                 Me.Enabled = True
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationPrint, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationPrint, Nothing)
             End Sub
 
         If Not _backgroundWorker.IsBusy Then
@@ -569,7 +569,7 @@ Partial Public Class CreditorsNotificationForm
                     End If
                     ' The document goes into the outgoing correspondence folder, under a subfolder
                     ' named after the document.
-                    Dim outgoingFolder As String = Path.Combine(App.Interop.CorrespondenceFolders.GetMailTypeFolder(ManProcRowCache.manproc_id, DBCommon.MailTypeEnum.Outgoing), _docName)
+                    Dim outgoingFolder As String = Path.Combine(App.Interop.CorrespondenceFolders.GetMailTypeFolder(ManProcRowCache.manproc_id, DBCommon.MailTypeEnum.MailOut), _docName)
                     Directory.CreateDirectory(outgoingFolder)
                     ' The dots were already removed from creditor names by GetFileName, so
                     ' ChangeExtension here cannot cut off part of the name.
@@ -603,7 +603,7 @@ Partial Public Class CreditorsNotificationForm
                 Progress.CloseP()
                 Me.Cursor = Cursors.Default
                 Me.Enabled = True
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationWord, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationWord, Nothing)
             End Sub
 
         If Not _backgroundWorker.IsBusy Then
@@ -779,7 +779,7 @@ Partial Public Class CreditorsNotificationForm
                 Progress.CloseP()
                 Me.Cursor = Cursors.Default
                 Me.Enabled = True
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationOnePdf, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationOnePdf, Nothing)
             End Sub
 
         If Not _backgroundWorker.IsBusy Then
@@ -901,7 +901,7 @@ Partial Public Class CreditorsNotificationForm
                 Progress.CloseP()
                 Me.Cursor = Cursors.Default
                 Me.Enabled = True
-                CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationManyPdf, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrCreditorsNotificationManyPdf, Nothing)
             End Sub
 
         If Not _backgroundWorker.IsBusy Then
@@ -986,7 +986,7 @@ Partial Public Class CreditorsNotificationForm
     End Function
 
     Public Sub OnAttachSign() Implements IExternalPacketCreditorsNotification.OnAttachSign
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrScanEgrul, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrScanEgrul, Nothing)
     End Sub
 
 

@@ -156,8 +156,8 @@ Namespace CreditorClaims
         Public ReadOnly Property AMAState As WorkspaceState
             Get
                 ' Reads the controller's state on every access, so the current procedure is always
-                ' used. This throws if the instance is not an IAmaController.
-                Return DirectCast(AMABaseController.Instance, IAmaController).AMAState
+                ' used. This throws if the instance is not an MainController.
+                Return DirectCast(AMABaseController.Instance, MainController).AMAState
             End Get
         End Property
 
@@ -181,7 +181,7 @@ Namespace CreditorClaims
 
             Dim result As Guid
             Select Case ProcID
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Prof), DBCommon.GetGuid(DBCommon.ManagerProcedureType.Ozdp), DBCommon.GetGuid(DBCommon.ManagerProcedureType.Vnesh)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
 
                     Select Case preference
                         Case CreditorPreference.UnequalCounter    ' "в пользу кредитора"
@@ -193,7 +193,7 @@ Namespace CreditorClaims
                         Case Else  'при открытии исх данных "заявление должника о признании недействительной сделки в рамках процедуры"
                             result = MeetingDeactivationDebtorDealGroupId
                     End Select
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                     Select Case preference
                         Case CreditorPreference.UnequalCounter    ' "в пользу кредитора"
                             result = Me.VDDeactivationCreditorDealGroupId
@@ -206,7 +206,7 @@ Namespace CreditorClaims
                     End Select
                 ' VU and UD share the RI* groups. Their debtor fallback reuses the VD debtor
                 ' group, so РД, РИ and УД all open the same debtor application.
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU), DBCommon.GetGuid(DBCommon.ManagerProcedureType.UD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization), DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                     Select Case preference
                         Case CreditorPreference.UnequalCounter    ' "в пользу кредитора"
                             result = Me.RIDeactivationCreditorDealGroupId
@@ -232,17 +232,17 @@ Namespace CreditorClaims
         ''' <returns>Название процедуры.</returns>
         Private Function GetReportTypeByProcedure(ByVal ProcID As Guid) As String
             Select Case ProcID
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Prof)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                     GetReportTypeByProcedure = "КП"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Ozdp)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
                     GetReportTypeByProcedure = "ОД"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Vnesh)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                     GetReportTypeByProcedure = "ВУ"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                     GetReportTypeByProcedure = "РД"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                     GetReportTypeByProcedure = "РИ"
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.UD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                     GetReportTypeByProcedure = "УД"
                 Case Else
                     GetReportTypeByProcedure = String.Empty
@@ -258,17 +258,17 @@ Namespace CreditorClaims
             Dim result As Guid
 
             Select Case ProcID
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Prof)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
                     result = Me._TradeDeactivationGroupId
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Ozdp)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew)
                     result = Me.RazrResult
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Vnesh)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
                     result = Me.OtchetKURefId
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
                     result = Me.ProfOsparivanie_p1
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
                     result = Me.LossExtraction_p1
-                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.UD)
+                Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
                     result = Me.OtchetRyn
             End Select
 
@@ -290,7 +290,7 @@ Namespace CreditorClaims
             Try
                 ' Applications are refused in the observation procedure before any template lookup
                 ' happens.
-                If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Naljud) Then
+                If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) Then
                     Alert.Info(DirectCast(Nothing, IWin32Window), "Формирование искового заявления по выбранному основанию недоступно в процедуре наблюдения в соответствии со ст. 66 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ")
                 Else
                     Dim report_type_ID As Guid
@@ -384,7 +384,7 @@ Namespace CreditorClaims
             ' m_messageText keeps its earlier value when documentId matches neither branch. The
             ' Open button handler sends whatever is stored there.
             If documentId = 10557 Then
-                If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD) Then
+                If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
                     fictuousDocumentId = Me.VuOsparivanie_p1
                 End If
 
@@ -395,11 +395,11 @@ Namespace CreditorClaims
 
             ' The action id is set only for VU, VD and UD. Other procedures query with Guid.Empty
             ' as the action id.
-            If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU) Then
+            If Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
                 fictuousActionId = RdLoss_p1
-            ElseIf Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD) Then
+            ElseIf Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
                 fictuousActionId = RdOsparivanie_p1
-            ElseIf Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.UD) Then
+            ElseIf Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
                 fictuousActionId = UdOtchetRn
             End If
 
@@ -412,7 +412,7 @@ Namespace CreditorClaims
                 Dim reports As New ActionDocumentForm(Me.AMAState.ManProcId, fictuousDocumentgroupValue.action_id, fictuousDocumentgroupValue.document_id, m_Troller, True, Nothing, Nothing, "")
                 ' Statistics are sent before the dialog opens, whether or not a document is
                 ' produced.
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.Development, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Development, Nothing)
 
                 ' The form is disposed once the modal dialog closes.
                 Using (reports)
@@ -437,7 +437,7 @@ Namespace CreditorClaims
 
         Private Sub SendActivityToGoogleAnalitics(sender As Object, e As EventArgs)
 
-            Dim controller As IAmaController = DirectCast(AMABaseController.Instance, IAmaController)
+            Dim controller As MainController = DirectCast(AMABaseController.Instance, MainController)
 
             ' Nothing is sent when no procedure is selected. The label comes from m_messageText
             ' set by ShowFictitiousBankruptcyDoc.
@@ -451,7 +451,7 @@ Namespace CreditorClaims
         'task 62506-04-10
         Public Function IsPhysicsProcedureType() As Boolean
             ' Only VD, VU and UD count as physics procedures here.
-            Return Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VD) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.VU) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.UD)
+            Return Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
         End Function
     End Class
 
@@ -490,7 +490,7 @@ Namespace CreditorClaims
         End Function
 
         Public Sub OnCreateNewDeal() Implements IDealsExternal.OnCreateNewDeal
-            DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.CreateDeal, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDeal, Nothing)
             GoogleAnalytics.Instance.SendAction("Анализ сделок", "Сделки", "Добавление сделки")
         End Sub
 
@@ -685,8 +685,8 @@ Namespace CreditorClaims
         ''' </summary>
         ''' <param name="section">Раздел Datamart на основе которого строится статистика</param>
         Private Sub SendStatistic(section As DMStatisticSections)
-            Dim amaController = TryCast(AMABaseController.Instance, IAmaController)
-            ' Does nothing when the controller does not implement IAmaController.
+            Dim amaController = TryCast(AMABaseController.Instance, MainController)
+            ' Does nothing when the controller does not implement MainController.
             amaController?.DoSendStatisticToDatamart(section, Nothing)
         End Sub
     End Class

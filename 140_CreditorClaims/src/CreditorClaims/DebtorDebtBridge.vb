@@ -16,7 +16,7 @@ Namespace CreditorClaims
 
         Protected ReadOnly Property AMAState As WorkspaceState
             Get
-                Return CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).AMAState
+                Return CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState
             End Get
         End Property
 
@@ -164,7 +164,7 @@ Namespace CreditorClaims
                 row.region2 = info.region
                 row.a_address = info.address
                 row.a_address2 = info.addressf
-                row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Enterprise)
+                row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company)
                 Dim Name As String
                 ' The short title is preferred, with the full title as fallback. It becomes both
                 ' lastname and ContactFullName.
@@ -175,7 +175,7 @@ Namespace CreditorClaims
                 End If
                 row.lastname = Name
                 row.ContactFullName = Name
-                If row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.FOMSCompany) OrElse row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Bank) OrElse row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Union) Then
+                If row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Person) OrElse row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Bank) OrElse row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Tax) Then
                     If row.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Bank) Then
                         row.middlename = info.bank_korrschet
                         row.firstname = info.bank_bik
@@ -198,7 +198,7 @@ Namespace CreditorClaims
             Dim dsAccount As New OBVEVO.Data.AccountDS
             Using frm As New AccountTransactionForm(AMAState.ManProcId, Guid.Empty,
                                                     AccountingViewState.AccountingAccount,
-                                                    OBVEVO.Data.DBCommon.AccountingTypeEnum.income,
+                                                    OBVEVO.Data.DBCommon.AccountingTypeEnum.Income,
                                                     False, False, False, True, Nothing, Nothing,
                                                     False,
                                                     dsAccount,
@@ -228,12 +228,12 @@ Namespace CreditorClaims
         ''' </summary>
         Public Function AddIncome(owner As System.Windows.Forms.IWin32Window, Optional title As String = "") As OBVEVO.Data.AccountDS.AccountTransactionRow Implements IDebtorDebtBridge.AddIncome
 
-            CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.IncomeDebitor, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.IncomeDebitor, Nothing)
 
             Dim dsAccount As New OBVEVO.Data.AccountDS
             Using frm As New AccountTransactionForm(AMAState.ManProcId, Guid.Empty,
                                                     AccountingViewState.AccountingAccount,
-                                                    OBVEVO.Data.DBCommon.AccountingTypeEnum.income,
+                                                    OBVEVO.Data.DBCommon.AccountingTypeEnum.Income,
                                                     False, False, False, True, Nothing, Nothing,
                                                     False,
                                                     dsAccount,
@@ -253,7 +253,7 @@ Namespace CreditorClaims
 
             ' Opens an existing income transaction for viewing only.
             Using frm As New AccountTransactionForm(AMAState.ManProcId, transactionId,
-                                                          OBVEVO.Data.DBCommon.AccountingTypeEnum.income, False, True, False, False, False, Nothing,
+                                                          OBVEVO.Data.DBCommon.AccountingTypeEnum.Income, False, True, False, False, False, Nothing,
                                                           Nothing, False,
                                                           True, Nothing)
                 ' The new FormOptions replaces whatever settings the constructor set, so
@@ -296,7 +296,7 @@ Namespace CreditorClaims
         ''' All statistics from this adapter go through the host controller with no extra data.
         ''' </summary>
         Private Sub SendStatisticsToDatamart(sectionCode As Interop.Datamart.DMStatisticSections)
-            CType(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(sectionCode, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(sectionCode, Nothing)
         End Sub
 
         ''' <summary>

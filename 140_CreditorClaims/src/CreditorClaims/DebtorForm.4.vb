@@ -34,7 +34,7 @@ Partial Public Class DebtorForm
 
     Protected ReadOnly Property AMAState As WorkspaceState
         Get
-            Return DirectCast(AMABaseController.Instance, IAmaController).AMAState
+            Return DirectCast(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -93,14 +93,6 @@ Partial Public Class DebtorForm
     End Sub
 
 #End Region
-
-    <DllImport("user32", EntryPoint:="EnableMenuItem")>
-    Private Shared Function EnableMenuItem(ByVal menu As IntPtr, ByVal itemID As Integer, ByVal itemInfo As Integer) As Integer
-    End Function
-
-    <DllImport("user32", EntryPoint:="GetSystemMenu")>
-    Private Shared Function GetSystemMenu(ByVal hWnd As IntPtr, ByVal revert As Boolean) As IntPtr
-    End Function
 
 #Region "Private Methods"
 
@@ -166,7 +158,7 @@ Partial Public Class DebtorForm
         _flagFirst = _debtorId = Guid.Empty
         _flagSecond = DBCommon.ProcedureForPhysical(_managerProcedureId)
         ' The deregistered checkbox is shown only for the deceased-physical procedure type.
-        cbDeregistered.Visible = _managerProcedureId = CType(DBCommon.GetGuid(CType(DBCommon.ManagerProcedureType.ДолжникФизическоеЛицоУмер, DBCommon.ManagerProcedureType)), Guid)
+        cbDeregistered.Visible = _managerProcedureId = CType(DBCommon.GetGuid(CType(DBCommon.ManagerProcedureType.DeceasedDebtor, DBCommon.ManagerProcedureType)), Guid)
 
         Try
             cbSecurityLevels.DataSource = DBCommon.SecurityLevelNames
@@ -248,7 +240,7 @@ Partial Public Class DebtorForm
 
 
             'если он умер, то делаем видимыми элементы с информацией о смерти, в противном случае - нет 
-            If _managerProcedureId = DBCommon.GetGuid(CType(DBCommon.ManagerProcedureType.ДолжникФизическоеЛицоУмер, DBCommon.ManagerProcedureType)) Then
+            If _managerProcedureId = DBCommon.GetGuid(CType(DBCommon.ManagerProcedureType.DeceasedDebtor, DBCommon.ManagerProcedureType)) Then
                 pnlPhysicalStatus.Visible = False
                 pnlDeceasedInfo.Visible = True
             Else
@@ -426,11 +418,11 @@ Partial Public Class DebtorForm
 #End Region
 
     Private Sub SendStatistic203()
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(203, DMStatisticSections), Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(203, DMStatisticSections), Nothing)
     End Sub
 
     Private Sub SendStatistic310()
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(310, DMStatisticSections), Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(310, DMStatisticSections), Nothing)
     End Sub
 
     Private Sub ApplyAddressLabels()
@@ -465,7 +457,7 @@ Partial Public Class DebtorForm
             End If
 
             ' A deceased debtor has no receiving-payments tab.
-            If DBCommon.GetProcedureType(_managerProcedureId, Nothing) = DBCommon.ManagerProcedureType.ДолжникФизическоеЛицоУмер Then
+            If DBCommon.GetProcedureType(_managerProcedureId, Nothing) = DBCommon.ManagerProcedureType.DeceasedDebtor Then
                 tabProps.TabPages.Remove(tabReceivingPayments)
             End If
         Else 'ЕСЛИ ЮРЛИЦО, ТО УДАЛЯЕМ ВКЛАДКИ

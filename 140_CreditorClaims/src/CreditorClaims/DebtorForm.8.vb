@@ -231,7 +231,7 @@ Partial Public Class DebtorForm
 
         Dim paymentInfo As String
 
-        If _managerProcedureId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedCitizen) Then
+        If _managerProcedureId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor) Then
             paymentInfo = BuildDeathText()
         Else
             paymentInfo = BuildStatusText()
@@ -821,7 +821,7 @@ Partial Public Class DebtorForm
     ''' Records the save under the ward-save statistics section.
     ''' </summary>
     Public Sub OnSaveHeir() Implements IExternalDebtor.OnSaveHeir
-        DirectCast(OBVEVO.UIBase.AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.stsDebtor_WardSave, Nothing)
+        DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.stsDebtor_WardSave, Nothing)
     End Sub
 
     ''' <summary>

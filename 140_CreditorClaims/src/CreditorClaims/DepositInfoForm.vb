@@ -102,7 +102,7 @@ Public Class DepositInfoForm
                 _depositInfo.ReciveDate = Date.MinValue
             End If
         End If
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ProceedingReportLightSaveInfoDeposit, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ProceedingReportLightSaveInfoDeposit, Nothing)
         ManagerProcedureBO.UpdateInfoAboutDeposit(_depositInfoId, JsonConvert.SerializeObject(_depositInfo), Nothing)
         DialogResult = Windows.Forms.DialogResult.OK
         Close()
@@ -171,11 +171,11 @@ Public Class DepositInfoForm
         toolTipForBtnDoc.Active = False
         toolTipForBtnDoc.Hide(Me)
         toolTipForBtnDoc.Dispose()
-        CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ProceedingReportLightSaveInfoDeposit, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ProceedingReportLightSaveInfoDeposit, Nothing)
         Dim DocId As Guid = New Guid("{0000297A-0000-0000-0000-000000000000}")
         ' ManagerProcedureType103_13 uses the first document id; every other procedure type uses
         ' the second.
-        If Not Me._documentTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ManagerProcedureType103_13)) Then DocId = New Guid("{00002931-0000-0000-0000-000000000000}")
+        If Not Me._documentTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then DocId = New Guid("{00002931-0000-0000-0000-000000000000}")
 
         ' ActionDocument(0) below requires at least one row here.
         Dim addition As ActionDocumentDS = ActionDocumentBO.GetByDocumentAndProcedure(Me._documentTypeId, DocId)

@@ -246,13 +246,13 @@ Namespace CreditorClaims
 				If TypeOf AMABaseController.Instance Is AnalyticsController Then CType(AMABaseController.Instance, AnalyticsController).DoCommand("Refresh")
 
 				' #6163
-				Dim prevSelectedHeaderId As Guid = DBCommon.GetGuid(DBCommon.HeaderDocumentId.Стандартная)
+				Dim prevSelectedHeaderId As Guid = DBCommon.GetGuid(DBCommon.HeaderDocumentId.Bankruptcy)
 				' The statistic is sent only when the standard header is newly selected. Missing
 				' or empty HeaderData counts as Guid.Empty, which is different from the standard
 				' id.
 				If If(HeaderData?.Header.FirstOrDefault()?.document_id, Guid.Empty) <> prevSelectedHeaderId Then
 					If CType(Me.cmbHeaders.SelectedValue, Guid) = prevSelectedHeaderId Then
-						CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Header_DefaultHeaderSelected, Nothing)
+						CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Header_DefaultHeaderSelected, Nothing)
 					End If
 				End If
 

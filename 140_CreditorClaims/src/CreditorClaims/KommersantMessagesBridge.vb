@@ -51,7 +51,7 @@ Namespace CreditorClaims
         ''' <param name="mpId">id процедуры</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function GetInfoForSubmitionMessage(ByVal mpId As Guid) As SubmitionMessageInfo Implements ISubmitionMessageProvider.GetInfoForSubmitionMessage
+        Public Function GetInfoForSubmitionMessage(ByVal mpId As Guid) As GARTARO.Documents.Domain.SubmitionMessageInfo Implements ISubmitionMessageProvider.GetInfoForSubmitionMessage
             ' Reads the procedure, manager, court contact and debtor rows for one procedure.
             ' Absent text values become String.Empty and absent dates DateTime.MinValue, so
             ' readers of the result must treat MinValue as not set.
@@ -99,7 +99,7 @@ Namespace CreditorClaims
 
             ' The last argument is True only for the BANKROT_FL procedure type; the types are
             ' compared by their GUIDs.
-            Dim IsProcedureStartEqualsManagerAssign As Boolean = CheckProi(ProcedureStart, ManagerAssign, BeginFoundationCourt, AssignFoundationCourt, BeginFoundationType, AssignFoundtaionType, ProcedureStartResolute, ManagerAssignResolute, DBCommon.GetGuid(DBCommon.GetProcedureType(ProcedureInfo.procedure_id, Nothing)).Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.BANKROT_FL)))
+            Dim IsProcedureStartEqualsManagerAssign As Boolean = CheckProi(ProcedureStart, ManagerAssign, BeginFoundationCourt, AssignFoundationCourt, BeginFoundationType, AssignFoundtaionType, ProcedureStartResolute, ManagerAssignResolute, DBCommon.GetGuid(DBCommon.GetProcedureType(ProcedureInfo.procedure_id, Nothing)).Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)))
 
             Dim ManName As String = String.Empty
             Dim ManINN As String = String.Empty
@@ -230,9 +230,9 @@ Namespace CreditorClaims
         Private Function CheckProi(bankruptcyStartDate As Date, managerAssignDate As Date, beginFoundationCourt As String, assignFoundationCourt As String, beginFoundationType As DocumentOnInproductionProcedure,
                                    assignFoundtaionType As DocumentOnInproductionProcedure, Optional bankruptcyStartResolutionDate As Date = Nothing, Optional managerAssignResolutionDate As Date = Nothing,
                                    Optional isPersonBankruptcy As Boolean = False) As Boolean
-            If assignFoundtaionType = DocumentOnInproductionProcedure.NoDocument AndAlso Not isPersonBankruptcy Then
+            If assignFoundtaionType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention AndAlso Not isPersonBankruptcy Then
                 Return True
-            ElseIf isPersonBankruptcy AndAlso assignFoundtaionType = DocumentOnInproductionProcedure.ConclusionOnNo Then
+            ElseIf isPersonBankruptcy AndAlso assignFoundtaionType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Solution Then
                 Return True
             ElseIf bankruptcyStartResolutionDate <> Nothing AndAlso managerAssignResolutionDate <> Nothing Then
                 ' Both resolution dates are set, so they must be equal, and so must the court and
@@ -357,8 +357,8 @@ Namespace CreditorClaims
         ''' <remarks></remarks>
         Public Sub SendStatisticToDatamart(ByVal section As Integer) Implements IKommersantMessagesBridge.SendStatisticToDatamart
             ' DirectCast throws InvalidCastException if the controller instance does not implement
-            ' IAmaController.
-            Dim controller = DirectCast(AMABaseController.Instance, IAmaController)
+            ' MainController.
+            Dim controller = DirectCast(AMABaseController.Instance, MainController)
             ' The integer is passed on without a range check.
             Dim statisticSection = CType(section, DMStatisticSections)
             controller.DoSendStatisticToDatamart(statisticSection, Nothing)
@@ -370,7 +370,7 @@ Namespace CreditorClaims
         ''' <param name="mpId"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function GetSystemProcedureId(ByVal mpId As Guid) As Guid Implements IKommersantMessagesBridge.GetSystemProcedureId
+        Public Function GetSystemProcedureId(ByVal mpId As Guid) As Guid Implements ISubmitionMessageProvider.GetSystemProcedureId
             Return DBCommon.GetGuid(DBCommon.GetProcedureType(mpId, Nothing))
         End Function
 

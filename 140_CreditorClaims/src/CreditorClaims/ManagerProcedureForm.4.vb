@@ -192,11 +192,11 @@ Namespace CreditorClaims
                 row = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
                 ' Each flag is true when the procedure type, or the parent type of the row,
                 ' matches. The parent is checked only when p_parent_id is not null.
-                _allowsAppeals = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRecoverySimplified) OrElse _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRecovery) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.FinancialRecovery))
-                HasExtendedStatistics = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsSimplified) OrElse _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings))
-                UseBrowserHistoryEditor = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDeptor) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDeptor))
-                _allowsAbuse = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationSimplified) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation))
-                _allowsMemo = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementSimplified) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement))
+                _allowsAppeals = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor) OrElse _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew))
+                HasExtendedStatistics = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings) OrElse _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew))
+                UseBrowserHistoryEditor = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor))
+                _allowsAbuse = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew))
+                _allowsMemo = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew))
                 CanMove = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring))
                 IsReadOnlyMode = _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse (Not row.Isp_parent_idNull() AndAlso row.p_parent_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization))
             End If
@@ -517,7 +517,7 @@ Namespace CreditorClaims
         Private Shared Sub SendUserProcedureStatistic(procedureTypeId As Guid)
             ' The statistic is sent only for user procedure types, with no payload.
             If DBCommon.IsUserProcedureType(procedureTypeId) Then
-                DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(DMStatisticSections.UserProcedureCreated, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.UserProcedureCreated, Nothing)
             End If
         End Sub
     End Class

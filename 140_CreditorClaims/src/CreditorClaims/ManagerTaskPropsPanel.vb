@@ -325,8 +325,8 @@ Namespace CreditorClaims
 
                 ' If the main window shows another case, it is switched to this panel's case. The
                 ' outgoing registry opened below then contains the rows just added.
-                If manualMailOutId <> CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId Then
-                    CType(AMABaseController.Instance, IAmaController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
+                If manualMailOutId <> CType(AMABaseController.Instance, MainController).AMAState.ManProcId Then
+                    CType(AMABaseController.Instance, MainController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
                 End If
 
                 ' Opening the mail section, then the outgoing subsection, then refreshing brings
@@ -566,8 +566,8 @@ Namespace CreditorClaims
                 ' The wait cursor is set again because switching sections and refreshing follow.
                 Me.Cursor = Cursors.WaitCursor
 
-                If manualMailOutId <> CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId Then
-                    CType(AMABaseController.Instance, IAmaController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
+                If manualMailOutId <> CType(AMABaseController.Instance, MainController).AMAState.ManProcId Then
+                    CType(AMABaseController.Instance, MainController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
                 End If
 
                 AMABaseController.Instance.DoCommand("MailSection")
@@ -807,16 +807,16 @@ Namespace CreditorClaims
                     ' For type 11 the wording depends on the procedure type. tpnaBnkt and tpupBnkt
                     ' get fixed texts; any other procedure gets a generic sentence with the sender
                     ' name in the genitive.
-                    If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.tpnaBnkt) Then
+                    If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) Then
                         reportString = "Направлено уведомление органам управления должника об ограничениях и обязанностях должника в ходе наблюдения в соответствии со ст. 64 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ, а также запрошены сведения об имеющемся имуществе должника."
-                    ElseIf procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.tpupBnkt) Then
+                    ElseIf procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
                         reportString = "Направлен запрос руководителю должника с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу бухгалтерской и иной документации должника, печатей, штампов, материальных и иных ценностей конкурсному управляющему на основании абз. 2 п. 2 ст. 126 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ."
 
                     Else
                         reportString = String.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", StringUtils.GetTextToPadezh(senderName, Padezh.Genitive))
                     End If
                 Case 13
-                    If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.tpfuBnkt) Then
+                    If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
                         reportString = "Направлен запрос должнику с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу финансовому управляющему всех имеющихся банковских карт, ценных бумаг, товарно-материальных и иных ценностей."
                     End If
                 Case Else
@@ -884,7 +884,7 @@ Namespace CreditorClaims
                 ' GetIsScan runs inside this Try. A missing or malformed _taskProps therefore only
                 ' loses the statistic and does not block completing the task.
                 If GetIsScan() Then
-                    CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssAutoReports, Nothing)
+                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssAutoReports, Nothing)
                 End If
             Catch ex As Exception
                 _log_.ErrorFormat("Ошибка при отправке статистики на Google: {0}", ex)
@@ -1232,10 +1232,10 @@ Namespace CreditorClaims
                 Select Case currentTask.Тип.Второстепенный
                     Case "О_введении_процедуры"
                         OBVEVO.Interop.Elrolor.PostElrolorMessage(manprocRow.manager_id, manprocRow.procedure_id, manprocRow.deptor_id, Nothing, elrolorClassName)
-                        If manprocRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.tpupBnkt) Then
-                            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssEditCourtBankKU, Nothing)
-                        ElseIf manprocRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.tpfuBnkt) Then
-                            CType(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssEditCourtBankFU, Nothing)
+                        If manprocRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
+                            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssEditCourtBankKU, Nothing)
+                        ElseIf manprocRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
+                            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmssEditCourtBankFU, Nothing)
                         End If
                     Case "О_собрании_кредиторов"
                         ' The current meeting is looked up by whether the debtor is a builder. IIf
@@ -1304,7 +1304,7 @@ Namespace CreditorClaims
             Dim attention As Integer = 1
             Dim nameConcat = letterTitle + "_" + attention.ToString()
             'Получаем название рабочей папки в зависимости от текущего дела банкротства
-            Dim ServerFolder As String = CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(managProcId).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.ddmtMailOut)
+            Dim ServerFolder As String = CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(managProcId).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
             ' проверяем есть ли он на сервере
             If Not Directory.Exists(ServerFolder) Then
                 ' создаем его
@@ -1575,7 +1575,7 @@ Namespace CreditorClaims
 
         Private Function GetFolderPath(letterTitle As String) As String
 
-            Dim ServerFolder As String = CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(managProcId).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.ddmtMailOut)
+            Dim ServerFolder As String = CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(managProcId).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
             ' проверяем есть ли он на сервере
             If Not Directory.Exists(ServerFolder) Then
                 Directory.CreateDirectory(ServerFolder)
@@ -1668,7 +1668,7 @@ Namespace CreditorClaims
         ''' </summary>
         Protected ReadOnly Property AMAState() As WorkspaceState
             Get
-                Return CType(AMABaseController.Instance, IAmaController).AMAState
+                Return CType(AMABaseController.Instance, MainController).AMAState
             End Get
         End Property
 

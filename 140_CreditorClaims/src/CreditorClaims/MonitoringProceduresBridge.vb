@@ -18,7 +18,7 @@ Namespace CreditorClaims
         ''' both.
         ''' </summary>
         Public Sub OpenManagerProcedureListDoc() Implements IMonitoringProceduresBridge.OpenManagerProcedureListDoc
-            Dim controller = DirectCast(AMABaseController.Instance, IAmaController)
+            Dim controller = DirectCast(AMABaseController.Instance, MainController)
             ReportBO.PrintManagerProcedureList(controller.AMAState.MainForm.ProceduresList)
             GoogleAnalytics.Instance().SendAction("Процедура", "Печать списка процедур", "Таблица Excel")
             controller.DoSendStatisticToDatamart(DMStatisticSections.dmssPrintList, Nothing)
@@ -36,7 +36,7 @@ Namespace CreditorClaims
             End If
         End Sub
 
-        Public Function GetAmaEdition() As String Implements IMonitoringProceduresBridge.GetAmaEdition
+        Public Function GetAmaEdition() As String Implements IMonitoringProceduresBridge.GetGartaroEdition
             Return WorkspaceState.ProductEdition
         End Function
 

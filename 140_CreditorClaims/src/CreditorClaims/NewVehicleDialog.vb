@@ -30,7 +30,7 @@ Public Class NewVehicleDialog
     End Sub
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
     ''' <summary>
@@ -100,7 +100,7 @@ Public Class NewVehicleDialog
 #Region "Save data"
 
     Private Sub SaveItem()
-        Dim groupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.ТранспортныеСредства)
+        Dim groupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.Transport)
         Dim ds As ItemListDS = New ItemListDS
         Dim dr As ItemListDS.ItemListRow = BO.ItemListBO.NewItemListRow(ds)
 

@@ -286,7 +286,7 @@ Namespace CreditorClaims
                 ' For these types a first name is required too. For a bank, firstname holds
                 ' bank_bik and middlename holds bank_korrschet, so a bank without bank_bik also
                 ' forces the review form.
-                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Арбитражный_управляющий) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.РеестродержательСД) Then
+                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Tax) Then
                     If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                         ContactRow.middlename = digest.bank_korrschet
                         ContactRow.firstname = digest.bank_bik
@@ -299,7 +299,7 @@ Namespace CreditorClaims
                 ' Cancelling deletes the record and logs the deletion.
                 ContactDS.Contact.AddContactRow(ContactRow)
                 ContactBO.Create(ContactDS, Nothing)
-                ContactController.AddLogsForDataSet(ContactDS, "Создана запись ", CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+                ContactController.AddLogsForDataSet(ContactDS, "Создана запись ", CType(AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
                 If EfrsbSetting Then
                     eForm = EfrsbSetting
                 End If
@@ -355,18 +355,18 @@ Namespace CreditorClaims
             ' Types not listed keep the directory search settings the base class sets. Регистратор
             ' and Конкурсный_кредитор search without a category.
             Select Case [type]
-                Case Is = DBCommon.ContactType.Регистратор
+                Case Is = DBCommon.ContactType.Other
                     MyBase.Analytics.SearchInAnalytics = True
-                Case Is = DBCommon.ContactType.РеестродержательСД
-                    MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Регистраторы.ToString
+                Case Is = DBCommon.ContactType.Tax
+                    MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Предприятие.ToString
                     MyBase.Analytics.SearchInAnalytics = True
                 Case Is = DBCommon.ContactType.Bank
                     MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Банки.ToString
                     MyBase.Analytics.SearchInAnalytics = True
-                Case Is = DBCommon.ContactType.Временный_управляющий
-                    MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.АУ.ToString
+                Case Is = DBCommon.ContactType.Commissioner
+                    MyBase.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.ГосударственныйОрган.ToString
                     MyBase.Analytics.SearchInAnalytics = True
-                Case Is = DBCommon.ContactType.Конкурсный_кредитор
+                Case Is = DBCommon.ContactType.SelfRegulatoryOrganization
                     MyBase.Analytics.SearchInAnalytics = True
             End Select
 
@@ -430,7 +430,7 @@ Namespace CreditorClaims
                 ContactRow.lastname = lastname
                 ContactRow.ContactFullName = lastname
                 ' РеестродержательСД is not in this check, so here it needs only a last name.
-                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Арбитражный_управляющий) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
+                If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) OrElse ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                     If ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank) Then
                         ContactRow.middlename = digest.bank_korrschet
                         ContactRow.firstname = digest.bank_bik
@@ -441,7 +441,7 @@ Namespace CreditorClaims
                 End If
                 ContactDS.Contact.AddContactRow(ContactRow)
                 ContactBO.Create(ContactDS, Nothing)
-                ContactController.AddLogsForDataSet(ContactDS, "Создана запись ", CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+                ContactController.AddLogsForDataSet(ContactDS, "Создана запись ", CType(AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
                 If EfrsbSetting Then
                     eForm = EfrsbSetting
                 End If

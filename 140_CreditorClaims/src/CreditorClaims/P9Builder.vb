@@ -92,8 +92,8 @@ Namespace CreditorClaims
             Dim deptorAccountBridge As New DebtorAccountBridge()
             ' The dialog takes the debtor and procedure ids from AMAState rather than from
             ' DeptorID and ManProcId. It also gets the debtor's current accounts, loaded here.
-            Dim debtorId As Guid = CType(AMABaseController.Instance, IAmaController).AMAState.DebtorID
-            Dim procId As Guid = CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId
+            Dim debtorId As Guid = CType(AMABaseController.Instance, MainController).AMAState.DebtorID
+            Dim procId As Guid = CType(AMABaseController.Instance, MainController).AMAState.ManProcId
             Dim deptorAccounts As DeptorAccountDS = DeptorAccountBO.GetByDeptorId(debtorId)
             Return New FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, WorkspaceState.MaxSupportDate, CType(deptorAccountBridge, IDebtorAccountBridge), deptorAccounts, procId, debtorId, WorkspaceState.CurrentUser.Id, True, False, False)
 
@@ -180,14 +180,14 @@ Namespace CreditorClaims
                                   draft_test.post_index2, draft_test.region2, draft_test.city2, draft_test.a_address2)
                 ' Marks the new contact as a creditor; CreditOrganizationsList sets the bank type
                 ' instead.
-                draft_test.type_id = DBCommon.GetGuid(DBCommon.ContactType.Сreditor)
+                draft_test.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
                 creditorDs.Contact.AddContactRow(draft_test)
                 ' The row is stored before the edit dialog opens, because the dialog is given this
                 ' row's contact_id.
                 ContactBO.Create(creditorDs, Nothing)
 
                 ContactController.AddLogsForDataSet(creditorDs, "Создана запись ",
-                                                CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+                                                CType(AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
 
                 ' The user check runs only when both flags are set. Otherwise the stored row is
                 ' returned unchecked.
@@ -217,7 +217,7 @@ Namespace CreditorClaims
         Public Sub New()
             Title = "Кредитные организации"
             Me.IsCreateNewObject = True
-            Me.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Banks.ToString()
+            Me.Analytics.CategorySearch = DBCommon.AnalyticsSearchCategories.Банки.ToString()
             Me.Analytics.SearchInAnalytics = True
             Me.Columns = New ColumnInfo() _
                     {New ColumnInfo("ContactFullName", "Наименование", 100, True, True, , SortDirection.Ascending), _
@@ -302,7 +302,7 @@ Namespace CreditorClaims
                 ContactBO.Create(creditorDs, Nothing)
 
                 ContactController.AddLogsForDataSet(creditorDs, "Создана запись ",
-                                                CType(AMABaseController.Instance, IAmaController).AMAState.ManProcId, Nothing)
+                                                CType(AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
 
 
                 ' From here on, nameIsEmpty equals eEfrsbSetting. It is true if the caller asked

@@ -115,7 +115,7 @@ Partial Public Class PacketRequestForm
 
     Private ReadOnly Property AMAState As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, IAmaController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -434,7 +434,7 @@ Partial Public Class PacketRequestForm
     ''' Request groups other than these three send no statistic.
     ''' </summary>
     Private Sub TransitStatisticToDatamart()
-        Dim curViewModel = CType(AMABaseController.Instance, IAmaController)
+        Dim curViewModel = CType(AMABaseController.Instance, MainController)
         Select Case _requestGroup
             Case PartyKind.Debtor
                 curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestDebtor, Nothing)
@@ -489,7 +489,7 @@ Partial Public Class PacketRequestForm
     Private Sub _backgroundWorker_RunWorkerCompleted(sender As Object, e As ComponentModel.RunWorkerCompletedEventArgs)
         Progress.CloseP()
 
-        Dim curViewModel = CType(AMABaseController.Instance, IAmaController)
+        Dim curViewModel = CType(AMABaseController.Instance, MainController)
         Select Case _requestGroup
             Case PartyKind.Debtor
                 curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestPrintDebtor, Nothing)
@@ -583,7 +583,7 @@ Partial Public Class PacketRequestForm
     ''' BuildEditRequestWord creates it before copying the document into it.
     ''' </summary>
     Private Function GetSaveDirectory(fileName As String) As String
-        Dim saveDirectory As String = App.Interop.CorrespondenceFolders.GetMailTypeFolder(BO.ManagerProcedureBO.GetByManProcId(_man_proc_id).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.Outcome)
+        Dim saveDirectory As String = App.Interop.CorrespondenceFolders.GetMailTypeFolder(BO.ManagerProcedureBO.GetByManProcId(_man_proc_id).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
         If Not Directory.Exists(saveDirectory) Then
             Directory.CreateDirectory(saveDirectory)
         End If
@@ -613,7 +613,7 @@ Partial Public Class PacketRequestForm
     Private Function GetSaveFolder(fileName As String) As String
         Dim index As Integer = 1
         Dim uniqueName As String = fileName & "_" & index.ToString()
-        Dim mailFolder As String = App.Interop.CorrespondenceFolders.GetMailTypeFolder(BO.ManagerProcedureBO.GetByManProcId(_man_proc_id).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.Outcome)
+        Dim mailFolder As String = App.Interop.CorrespondenceFolders.GetMailTypeFolder(BO.ManagerProcedureBO.GetByManProcId(_man_proc_id).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
         If Not Directory.Exists(mailFolder) Then
             Directory.CreateDirectory(mailFolder)
         End If
@@ -1733,7 +1733,7 @@ Partial Public Class PacketRequestForm
     Public Sub OnEditRequestCompleted(sender As Object, e As ComponentModel.RunWorkerCompletedEventArgs)
         Progress.CloseP()
 
-        Dim curViewModel = CType(AMABaseController.Instance, IAmaController)
+        Dim curViewModel = CType(AMABaseController.Instance, MainController)
         Select Case _requestGroup
             Case PartyKind.Debtor
                 curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestEdit, Nothing)
@@ -1964,12 +1964,12 @@ Partial Public Class PacketRequestForm
     End Sub
 
     Public Sub OnAttachSign() Implements IExternalPacketRequest.OnAttachSign
-        Dim curViewModel = CType(AMABaseController.Instance, IAmaController)
+        Dim curViewModel = CType(AMABaseController.Instance, MainController)
         curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestClickAttachSign, Nothing)
     End Sub
 
     Public Sub OnAddCopyOfMarriageCertificate() Implements IExternalPacketRequest.OnAddCopyOfMarriageCertificate
-        Dim curViewModel = CType(AMABaseController.Instance, IAmaController)
+        Dim curViewModel = CType(AMABaseController.Instance, MainController)
         curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestClickAddCopyOfMarriageCertificate, Nothing)
     End Sub
 

@@ -245,7 +245,7 @@ Public Class AuctionController : Inherits GridViewBase
 
         'Проверка вида ПА, если это процедура публикации и создается положение публикации, то вывести сообщение
         '10     Опубликование объявления
-        If OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(procId).ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.MNPTPublication)) Then
+        If OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(procId).ManagerProcedure(0).procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
             If documentTitle.Equals("Положение о торгах") Then
                 Alert.Info(Nothing, "Документ не предусматривает публикацию сообщения о торгах в газете «Коммерсантъ». При необходимости внесите в раздел 9 Положения соответствующую информацию")
             End If
@@ -390,14 +390,14 @@ End Namespace
 Namespace Addresses
 Public Class DataMartStatistic : Implements OBVEVO.Domain.Interfaces.IDataMartStatistic
 
-    Private Shared _controller As CreditorClaims.IAmaController
+    Private Shared _controller As ManagerProcedureForms.MainController
 
-    Private Shared ReadOnly Property GetController As CreditorClaims.IAmaController
+    Private Shared ReadOnly Property GetController As ManagerProcedureForms.MainController
         Get
             If _controller Is Nothing Then
                 ' Resolved once and kept; DirectCast throws if the base controller instance does
-                ' not implement IAmaController.
-                _controller = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, CreditorClaims.IAmaController)
+                ' not implement MainController.
+                _controller = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController)
             End If
             Return _controller
         End Get

@@ -36,7 +36,7 @@ namespace App.Payments
             var ExtrafloatingAssets = AssetsTotals.ExtrafloatingAssets(lsAssetsTotals);
             var FloatingAssets = AssetsTotals.FloatingAssets(lsAssetsTotals);
             // Guid.Empty marks this as a synthetic grand-total node, not a stored item group.
-            var AllItems = new AssetsTotals(Guid.Empty, "Всего имущества", AssetsType.ASSETS, AssetsTag.NONE);
+            var AllItems = new AssetsTotals(Guid.Empty, "Всего имущества", AssetsType.ASSETS, AssetsTag.None);
             // Pledged totals are built from the item list on their own, not from the group tree,
             // so they are not bounded by the non-current and current split.
             var DepositTotals = AssetsTotals.CreateDepositTotals(oItemListDS);
@@ -236,7 +236,7 @@ namespace App.Payments
 
             // This is the same synthetic grand-total node as in BuildFromProcedure, and it has the
             // same ordering need: add the subgroups first, then read the totals.
-            var AllItems = new AssetsTotals(Guid.Empty, "Всего имущества", AssetsType.ASSETS, AssetsTag.NONE);
+            var AllItems = new AssetsTotals(Guid.Empty, "Всего имущества", AssetsType.ASSETS, AssetsTag.None);
             var DepositTotals = AssetsTotals.CreateDepositTotals(oItemListDS);
             // This must run before the result initializer reads AllItems totals.
             AllItems.AddSubGroup(ExtrafloatingAssets);
@@ -440,8 +440,8 @@ namespace App.Payments
             {
                 // The group kind is cast straight to AssetsType, so the stored kind values must
                 // match that enum.
-                var oAssetsTotals = new AssetsTotals(group.group_id, group.name, (AssetsType)group.kind, AssetsTag.NONE);
-                if (oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.DEBITOR_DEBT))
+                var oAssetsTotals = new AssetsTotals(group.group_id, group.name, (AssetsType)group.kind, AssetsTag.None);
+                if (oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt))
                 {
                     // Debtor debt totals come from the debts marked as included, not from the item
                     // list used by every other group.
@@ -475,7 +475,7 @@ namespace App.Payments
                 // calculation still sees the unit values computed above. Moving the zeroing
                 // earlier would change what CalculateSubGroupKm receives.
                 if (oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.MOVEMENT_EXPENSES) ||
-                    oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.DEBITOR_DEBT))
+                    oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.DeptorsDebt))
                 {
                     // A worked example: a debtor debt group computed with 3 included units ends
                     // with UnitInc 0 and UnitExc 0. Its money totals are left unchanged.
@@ -486,7 +486,7 @@ namespace App.Payments
                 // When Settings.Instance.AVAT is off, the EXTRAFLOATING group is still calculated
                 // but never added to the result. ExtrafloatingAssets then receives a list without
                 // that group.
-                if (!Settings.Instance.AVAT && oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.EXTRAFLOATING))
+                if (!Settings.Instance.AVAT && oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.NDS))
                 {
                     // Skipping at this point means the dropped group's subgroup work was already
                     // done and is thrown away.

@@ -123,7 +123,7 @@ Public Class FinanalizPropertiesForm
 
         ' The results tab stays only for the two procedure types named here. The Contains check
         ' makes a repeated call harmless.
-        If Not (procDefinationId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProcedureRTOKryzisRukovoditelja) OrElse procDefinationId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ProcedureRTOSanacia)) Then
+        If Not (procDefinationId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) OrElse procDefinationId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation)) Then
             If TabControl1.Contains(Me.tabResults) Then
                 TabControl1.Controls.Remove(Me.tabResults)
             End If
@@ -498,7 +498,7 @@ Public Class FinanalizPropertiesForm
 
         Generate(New FAGeneratorNG(_manProcId, _managerId, _procedureId, _debtorId, FinanalizID), Settings.FINANALIZ_CODE_2)
 
-        CType(AMABaseController.Instance, CreditorClaims.IAmaController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.FMSOU, Nothing)
+        CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.FMSOU, Nothing)
 
     End Sub
 

@@ -6,16 +6,16 @@ using System.Web;
 using System.Web.UI;
 using System.Web.Script.Serialization;
 
-using bc3 = valvinia.db.bind_common3.Фабрики;
 
 
-using dbResultSet = gartaro.utility2.Rows;
-using Rows = gartaro.utility2.Rows;
 
 
 using gartaro;
+using valvinia.mod.alravio.debtor.КМ;
 using valvinia.retp;
 
+
+using valvinia.mod.alravio.bind_ama;
 
 namespace valvinia.mod.alravio.bind_gartaro
 {
@@ -124,7 +124,7 @@ namespace valvinia.mod.alravio.bind_gartaro
 
 					Учётная_единица dt = new Учётная_единица()
 					{
-						gartaro_id = row.item_id.ToString(),
+						ama_id = row.item_id.ToString(),
 						наименование = row.name,
 						краткоеОписание = краткоеОписание,
 						полноеОписание = полноеОписание,

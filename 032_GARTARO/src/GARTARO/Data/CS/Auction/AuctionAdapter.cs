@@ -199,15 +199,15 @@ namespace GARTARO.Data.CS.Auction
             }
             var curManagerProcedure = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure[0];
             // Personal items are added only for the two individual-debtor procedure types.
-            if (DBCommon.CheckProcedureType(curManagerProcedure.procedure_id, DBCommon.ManagerProcedureType.Fiz) ||
-                DBCommon.CheckProcedureType(curManagerProcedure.procedure_id, DBCommon.ManagerProcedureType.FizReal))
+            if (DBCommon.CheckProcedureType(curManagerProcedure.procedure_id, DBCommon.ManagerProcedureType.DebtRestructuring) ||
+                DBCommon.CheckProcedureType(curManagerProcedure.procedure_id, DBCommon.ManagerProcedureType.PropertyRealization))
             {
                 var listItemPersons = ItemListBO.GetItemListForIG(manProcId).ItemList;
                 foreach (ItemListDS.ItemListRow curItem in listItemPersons)
                 {
                     Dictionary<string, object> jsonObject = (Dictionary<string, object>)_ser.DeserializeObject(curItem.json);
                     // Items in the "Other" personal group are skipped.
-                    if (curItem.group_id != DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Other))
+                    if (curItem.group_id != DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Cash))
                     {
                         GetListPersonalItem(jsonObject, objects, curItem.group_id, curItem.item_id);
                     }
@@ -253,7 +253,7 @@ namespace GARTARO.Data.CS.Auction
 
             // The art group takes its price from total_cost_appraiser, and every other group from
             // cost_appraiser. A missing or empty price leaves 0.
-            if (group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Art))
+            if (group_id == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.ValuableProperty))
             {
 
                 if (!String.IsNullOrEmpty(((string)json_item["total_cost_appraiser"])))
