@@ -5,7 +5,6 @@ using Newtonsoft.Json;
 using OBVEVO.Domain.PacketRequest;
 using OBVEVO.Domain.PacketRequest.Settings;
 using OBVEVO.Domain.SaveToPathDocument;
-using OBVEVO.Domain.Utils.Types;
 using System;
 using System.Runtime.InteropServices;
 using System.Threading.Tasks;

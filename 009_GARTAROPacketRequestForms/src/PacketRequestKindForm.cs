@@ -1,6 +1,5 @@
 using GARTARO.WebView2Adapter;
 using OBVEVO.Domain.PacketRequest;
-using OBVEVO.Domain.Utils.Types;
 using System;
 using System.IO;
 using System.Runtime.InteropServices;

@@ -111,6 +111,14 @@ namespace GARTARO.PacketRequest.Forms
 
         public string GetDefaultSelection(bool isOnlySpouses) => JsonConvert.SerializeObject(GetDefaultSelected(isOnlySpouses));
 
+        /// <summary>
+        /// The requests a union packet holds when the caller names none: to the registry office (ЗАГС),
+        /// Rosreestr (ЕГРН), the social fund (СФР, formerly the pension and social insurance funds) and the
+        /// traffic police (ГИБДД). The spouses-only packet holds the same requests.
+        /// </summary>
+        private static RequestTypeEnum[] GetDefaultSelected(bool isOnlySpouses) =>
+            new[] { RequestTypeEnum.RegistryOffice, RequestTypeEnum.EGRN, RequestTypeEnum.SFR, RequestTypeEnum.Transport };
+
         public override void LogError(string message) => _log.Error(message);
 
         public override void LogDebug(string message) => _log.Debug(message);
@@ -340,7 +348,7 @@ namespace GARTARO.PacketRequest.Forms
             {
                 // The chooser dialog runs on the UI thread, and the pool task waits for the kind
                 // it returns.
-                var kind = View.Invoke(new Func<PacketRequestKind>(() => _controller.OpenPacketRequestKindForm(PacketRequestKind.Union)));
+                var kind = View.Invoke(new Func<PacketRequestKind>(() => _controller.OpenPacketRequestKindForm(PacketRequestKind.KO)));
                 return (PacketRequestKind)kind;
             });
 
@@ -355,7 +363,7 @@ namespace GARTARO.PacketRequest.Forms
                 {
                     // Choosing Union again keeps this instance. Any other kind builds a new script
                     // object, records the kind, and reloads the page for it.
-                    if (t.Result != PacketRequestKind.Union)
+                    if (t.Result != PacketRequestKind.KO)
                         View.Invoke(new Action(() =>
                         {
                             var external = BuildNewExternal(t.Result);

@@ -93,7 +93,7 @@ namespace GARTARO.PacketRequest.Forms
         }
 
         public UnionPacketRequestForm(IPacketRequestExternal external,
-            string webFormPath, PacketRequestKind kind = PacketRequestKind.Union)
+            string webFormPath, PacketRequestKind kind = PacketRequestKind.KO)
             : this()
         {
             _external = external;
@@ -159,7 +159,7 @@ namespace GARTARO.PacketRequest.Forms
             // Any other kind leaves the path as the bare folder, and the title stays unchanged.
             switch (_packetRequestKind)
             {
-                case PacketRequestKind.Union:
+                case PacketRequestKind.KO:
                     {
                         Text = "Пакетная генерация запросов";
                         path = Path.Combine(path, UNION_PACKET_REQUEST_PATH);

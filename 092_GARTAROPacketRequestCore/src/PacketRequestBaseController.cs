@@ -6,7 +6,6 @@ using log4net;
 using GARTARO.PacketRequest.Core.Interfaces;
 using GARTARO.PacketRequest.Data.Interfaces;
 using OBVEVO.Domain.DebtorFamily.Spouse;
-using OBVEVO.Domain.DebtorFamily.Spouse.SectionEntries;
 using OBVEVO.Domain.PacketRequest;
 using OBVEVO.Domain.PacketRequest.Settings;
 using OBVEVO.Domain.SaveToPathDocument;
@@ -101,7 +100,7 @@ namespace GARTARO.PacketRequest.Core
 		public bool ShowYesNo(string message) => _bridge.ShowYesNo(message);
 
 		public string ShowDigitalSignatureDialog(string pathToSave) => _bridge.ShowDigitalSignatureDialog(pathToSave);
-		public PacketRequestKind OpenPacketRequestKindForm(PacketRequestKind requestKind = PacketRequestKind.Enforcement) => _bridge.OpenPacketRequestKindForm(requestKind);
+		public PacketRequestKind OpenPacketRequestKindForm(PacketRequestKind requestKind = PacketRequestKind.KO) => _bridge.OpenPacketRequestKindForm(requestKind);
 
 		public abstract void CreateMailOut(RequestInfo[] requestInfos);
 

@@ -12,76 +12,76 @@ namespace GARTARO.PacketRequest.Core
     {
         /// <summary>
         /// Maps an exact, case-sensitive code to the enum. Unknown codes and null silently become
-        /// commersant, so a mistyped code yields a bank request rather than an error.
+        /// Other (the code of the Kommersant request), so a mistyped code yields that rather than an error.
         /// </summary>
         public static RequestTypeEnum GetRequestTypeEnum(this string type)
         {
             switch (type)
             {
                 case "commersant":
-                    return RequestTypeEnum.commersant;
+                    return RequestTypeEnum.Other;
                 case "ifns":
-                    return RequestTypeEnum.ifns;
+                    return RequestTypeEnum.Account;
                 case "gibdd":
-                    return RequestTypeEnum.gibdd;
+                    return RequestTypeEnum.Transport;
                 case "ssp":
-                    return RequestTypeEnum.ssp;
+                    return RequestTypeEnum.Bailiffs;
                 case "gims":
-                    return RequestTypeEnum.gims;
+                    return RequestTypeEnum.GIMS;
                 case "gostehnadzor":
-                    return RequestTypeEnum.gostehnadzor;
+                    return RequestTypeEnum.Gostekhnadzor;
                 case "rosimuschestvo":
-                    return RequestTypeEnum.rosimuschestvo;
+                    return RequestTypeEnum.Rosimushchestvo;
                 case "leader":
-                    return RequestTypeEnum.leader;
+                    return RequestTypeEnum.Director;
                 case "rosreestr":
-                    return RequestTypeEnum.rosreestr;
+                    return RequestTypeEnum.NotificationInFederalRegistrationService;
                 case "debtor":
-                    return RequestTypeEnum.debtor;
+                    return RequestTypeEnum.Debtor;
                 case "egrn":
-                    return RequestTypeEnum.egrn;
+                    return RequestTypeEnum.EGRN;
                 case "egrn_full":
-                    return RequestTypeEnum.egrn_full;
+                    return RequestTypeEnum.EGRN_FULL;
                 case "zags":
-                    return RequestTypeEnum.zags;
+                    return RequestTypeEnum.RegistryOffice;
                 case "bti":
-                    return RequestTypeEnum.bti;
+                    return RequestTypeEnum.BTI;
                 case "rospatent":
-                    return RequestTypeEnum.rospatent;
+                    return RequestTypeEnum.Rospatent;
                 case "lombard":
-                    return RequestTypeEnum.lombard;
+                    return RequestTypeEnum.Pawnshop;
                 case "szn":
-                    return RequestTypeEnum.szn;
+                    return RequestTypeEnum.EmploymentService;
                 case "admin":
-                    return RequestTypeEnum.admin;
+                    return RequestTypeEnum.Administration;
                 case "employer":
-                    return RequestTypeEnum.employer;
+                    return RequestTypeEnum.Employer;
                 case "rostehnadzor":
-                    return RequestTypeEnum.rostehnadzor;
+                    return RequestTypeEnum.Rostechnadzor;
                 case "rosavia":
-                    return RequestTypeEnum.rosavia;
+                    return RequestTypeEnum.Aviation;
                 case "bki":
-                    return RequestTypeEnum.bki;
+                    return RequestTypeEnum.BKI;
                 case "nsis":
-                    return RequestTypeEnum.nsis;
+                    return RequestTypeEnum.NSIS;
                 case "rosgvardia":
-                    return RequestTypeEnum.rosgvardia;
+                    return RequestTypeEnum.Regardie;
                 case "uvm":
-                    return RequestTypeEnum.uvm;
+                    return RequestTypeEnum.UVM;
                 case "depositary":
-                    return RequestTypeEnum.depositary;
+                    return RequestTypeEnum.Depositary;
                 case "securities":
-                    return RequestTypeEnum.securities;
+                    return RequestTypeEnum.SecuritiesRegistrar;
                 case "ckki":
-                    return RequestTypeEnum.ckki;
+                    return RequestTypeEnum.CKKI;
                 case "sfr":
-                    return RequestTypeEnum.sfr;
+                    return RequestTypeEnum.SFR;
                 case "unknownAccounts":
-                    return RequestTypeEnum.unknownAccounts;
+                    return RequestTypeEnum.BankRequest;
             }
-            // egrp has no string code here, so it can never come out of this method even though
-            // the org map lists it.
-            return RequestTypeEnum.commersant;
+            // RealEstate (egrp) has no string code here, so it can never come out of this method even
+            // though the org map lists it.
+            return RequestTypeEnum.Other;
         }
 
         /// <summary>
@@ -150,7 +150,7 @@ namespace GARTARO.PacketRequest.Core
         {
             // The flags start empty and each one is set at most once, so the HasFlag guards never
             // change the result. The output is just the OR of the three booleans.
-            PersonTypeFolder types = PersonTypeFolder.Empty;
+            PersonTypeFolder types = PersonTypeFolder.None;
             if (aboutWho.HasDebtor && !types.HasFlag(PersonTypeFolder.Debtor))
                 types |= PersonTypeFolder.Debtor;
             if (aboutWho.HasSpouse && !types.HasFlag(PersonTypeFolder.Spouse))
@@ -170,11 +170,11 @@ namespace GARTARO.PacketRequest.Core
             switch (procType)
             {
                 case "реализация имущества":
-                    return ProcedureTypeFolder.Firing;
+                    return ProcedureTypeFolder.RI;
                 case "реструктуризация долгов":
-                    return ProcedureTypeFolder.Restructuring;
+                    return ProcedureTypeFolder.RD;
                 case "умерший должник":
-                    return ProcedureTypeFolder.Dead;
+                    return ProcedureTypeFolder.UD;
                 default:
                     return ProcedureTypeFolder.None;
             }
@@ -190,7 +190,7 @@ namespace GARTARO.PacketRequest.Core
             switch (bankRequestType)
             {
                 case "unknownAccounts":
-                    return BankRequestType.ToUnknownAccounts;
+                    return BankRequestType.UnknownAccounts;
                 default:
                     return BankRequestType.None;
             }
@@ -198,39 +198,39 @@ namespace GARTARO.PacketRequest.Core
 
         /// <summary>
         /// Unlisted kinds fall back to RegulationOrgType.None in GetRegulationOrgType. Because of
-        /// the commersant default in GetRequestTypeEnum, an unknown string maps to Bank, not None.
+        /// the Other default in GetRequestTypeEnum, an unknown string maps to Commersant, not None.
         /// </summary>
         private static readonly IDictionary<RequestTypeEnum, RegulationOrgType> s_requestToOrgMapDictionary =
             new Dictionary<RequestTypeEnum, RegulationOrgType>
             {
-                [RequestTypeEnum.commersant] = RegulationOrgType.Bank,
-                [RequestTypeEnum.ifns] = RegulationOrgType.Tax,
-                [RequestTypeEnum.gibdd] = RegulationOrgType.Vehicle,
-                [RequestTypeEnum.egrp] = RegulationOrgType.Rosreestr,
-                [RequestTypeEnum.ssp] = RegulationOrgType.Soul,
-                [RequestTypeEnum.gims] = RegulationOrgType.Gims,
-                [RequestTypeEnum.gostehnadzor] = RegulationOrgType.Gostekhnadzor,
-                [RequestTypeEnum.rosimuschestvo] = RegulationOrgType.Rosimushestvo,
-                [RequestTypeEnum.rosreestr] = RegulationOrgType.Rosreestr,
-                [RequestTypeEnum.debtor] = RegulationOrgType.Foms,
-                [RequestTypeEnum.egrn] = RegulationOrgType.Egrn,
-                [RequestTypeEnum.egrn_full] = RegulationOrgType.EgrnFull,
-                [RequestTypeEnum.zags] = RegulationOrgType.Zags,
-                [RequestTypeEnum.bti] = RegulationOrgType.Bti,
-                [RequestTypeEnum.rospatent] = RegulationOrgType.Rospatent,
-                [RequestTypeEnum.lombard] = RegulationOrgType.Lombard,
-                [RequestTypeEnum.szn] = RegulationOrgType.Szn,
-                [RequestTypeEnum.admin] = RegulationOrgType.Admin,
-                [RequestTypeEnum.employer] = RegulationOrgType.Employer,
-                [RequestTypeEnum.rosavia] = RegulationOrgType.RosAvia,
-                [RequestTypeEnum.bki] = RegulationOrgType.Bki,
-                [RequestTypeEnum.nsis] = RegulationOrgType.Nsis,
-                [RequestTypeEnum.rosgvardia] = RegulationOrgType.Rosgvardia,
-                [RequestTypeEnum.uvm] = RegulationOrgType.Uvm,
-                [RequestTypeEnum.depositary] = RegulationOrgType.Depositary,
-                [RequestTypeEnum.securities] = RegulationOrgType.Securities,
-                [RequestTypeEnum.ckki] = RegulationOrgType.Ckki,
-                [RequestTypeEnum.sfr] = RegulationOrgType.Sfr
+                [RequestTypeEnum.Other] = RegulationOrgType.Commersant,
+                [RequestTypeEnum.Account] = RegulationOrgType.IFNS,
+                [RequestTypeEnum.Transport] = RegulationOrgType.GIBDD,
+                [RequestTypeEnum.RealEstate] = RegulationOrgType.Rosreestr,
+                [RequestTypeEnum.Bailiffs] = RegulationOrgType.SSP,
+                [RequestTypeEnum.GIMS] = RegulationOrgType.GIMS,
+                [RequestTypeEnum.Gostekhnadzor] = RegulationOrgType.Gostehnadzor,
+                [RequestTypeEnum.Rosimushchestvo] = RegulationOrgType.Rosimuschestvo,
+                [RequestTypeEnum.NotificationInFederalRegistrationService] = RegulationOrgType.Rosreestr,
+                [RequestTypeEnum.Debtor] = RegulationOrgType.Debtor,
+                [RequestTypeEnum.EGRN] = RegulationOrgType.EGRN,
+                [RequestTypeEnum.EGRN_FULL] = RegulationOrgType.EGRN_FULL,
+                [RequestTypeEnum.RegistryOffice] = RegulationOrgType.ZAGS,
+                [RequestTypeEnum.BTI] = RegulationOrgType.BTI,
+                [RequestTypeEnum.Rospatent] = RegulationOrgType.Rospatent,
+                [RequestTypeEnum.Pawnshop] = RegulationOrgType.Lombard,
+                [RequestTypeEnum.EmploymentService] = RegulationOrgType.SZN,
+                [RequestTypeEnum.Administration] = RegulationOrgType.Administration,
+                [RequestTypeEnum.Employer] = RegulationOrgType.Employer,
+                [RequestTypeEnum.Aviation] = RegulationOrgType.Rosavia,
+                [RequestTypeEnum.BKI] = RegulationOrgType.BKI,
+                [RequestTypeEnum.NSIS] = RegulationOrgType.NSIS,
+                [RequestTypeEnum.Regardie] = RegulationOrgType.Rosgvardia,
+                [RequestTypeEnum.UVM] = RegulationOrgType.UVM,
+                [RequestTypeEnum.Depositary] = RegulationOrgType.Depositary,
+                [RequestTypeEnum.SecuritiesRegistrar] = RegulationOrgType.SecuritiesRegistrator,
+                [RequestTypeEnum.CKKI] = RegulationOrgType.CKKI,
+                [RequestTypeEnum.SFR] = RegulationOrgType.SFR
             };
 
         internal static RegulationOrgType GetRegulationOrgType(this string requestType) =>

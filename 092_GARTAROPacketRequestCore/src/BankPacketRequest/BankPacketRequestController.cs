@@ -1,10 +1,8 @@
 using GARTARO.PacketRequest.Core.Interfaces;
 using GARTARO.PacketRequest.Core.UnionPacketRequest;
 using GARTARO.PacketRequest.Data.Interfaces;
-using GARTARO.PacketRequest.Forms.Interfaces.BankPacketRequest;
 using OBVEVO.Domain.Address;
 using OBVEVO.Domain.DebtorFamily.Spouse;
-using OBVEVO.Domain.DocumentSettings;
 using OBVEVO.Domain.Mails;
 using OBVEVO.Domain.PacketRequest;
 using OBVEVO.Domain.PacketRequest.Settings;
@@ -17,7 +15,6 @@ using System.Linq;
 using System.Runtime.Caching;
 using System.Windows;
 using System.Windows.Forms;
-using OBVEVO.Bridge.Common;
 using GARTARO.Documents.Core;
 using GARTARO.Documents.Domain;
 using GARTARO.Documents.Factory;
@@ -64,12 +61,12 @@ namespace GARTARO.PacketRequest.Core.BankPacketRequest
                 var requestTypeEnum = info.Type.GetRequestTypeEnum();
                 // Loan-body claims to other banks are recorded under the main-bank claim type, so
                 // both kinds of claim share one mail type.
-                mailOutInfo.RequestType = (requestTypeEnum == RequestTypeEnum.ClaimLoanBodyOtherBank)
-                    ? RequestTypeEnum.ClaimLoanBodyMainBank : requestTypeEnum;
+                mailOutInfo.RequestType = (requestTypeEnum == RequestTypeEnum.Other)
+                    ? RequestTypeEnum.BankRequest : requestTypeEnum;
                 mailOutInfo.DocumentName = DocumentNameHelper.GetMailOutName(info, null);
                 mailOutInfo.MailNumber = info.MailOutNumber;
                 mailOutInfo.PacketRequestPersons = info.PersonList;
-                mailOutInfo.MeasureReportType = MeasureReportType.Sended;
+                mailOutInfo.MeasureReportType = MeasureReportType.None;
                 mailOutInfo.ReportString = string.Empty;
                 mailOutInfo.RecipientName = info.OrgInfo.Title;
                 mailOutInfo.RecipientAddress = info.OrgInfo.Address;
@@ -111,13 +108,13 @@ namespace GARTARO.PacketRequest.Core.BankPacketRequest
             {
                 // Each output action maps to its own statistics section.
                 case PRINT_MARK:
-                    _bridge.SendStatisticToDatamart(DMStatisticSections.dmPacketRequestBank);
+                    _bridge.SendStatisticToDatamart(DMStatisticSections.PrintBankPacketRequest);
                     break;
                 case SAVE_AS_DOC_MARK:
-                    _bridge.SendStatisticToDatamart(DMStatisticSections.dmPacketRequestBankDoc);
+                    _bridge.SendStatisticToDatamart(DMStatisticSections.SaveAsDocBankPacketRequest);
                     break;
                 case SAVE_AS_PDF_MARK:
-                    _bridge.SendStatisticToDatamart(DMStatisticSections.dmPacketRequestBankPdf);
+                    _bridge.SendStatisticToDatamart(DMStatisticSections.SaveAsPdfBankPacketRequest);
                     break;
                 default:
                     // An unknown mark is only logged, and no statistics are sent.
@@ -311,8 +308,8 @@ namespace GARTARO.PacketRequest.Core.BankPacketRequest
             var condition = new BankCondition
             {
                 PersonTypeFolder = TemplateConditionHelper.GetPersonTypeByRequest(requestInfo),
-                ProcedureTypeFolder = procType != null ? TemplateConditionHelper.GetProcTypeFolder(procType) : ProcedureTypeFolder.Default,
-                BankRequestType = requestInfo.Type != null ? TemplateConditionHelper.GetBankRequestType(requestInfo.Type) : BankRequestType.Default
+                ProcedureTypeFolder = procType != null ? TemplateConditionHelper.GetProcTypeFolder(procType) : ProcedureTypeFolder.None,
+                BankRequestType = requestInfo.Type != null ? TemplateConditionHelper.GetBankRequestType(requestInfo.Type) : BankRequestType.None
             };
 
             return _documentProvider.GetBody(condition);
@@ -332,8 +329,8 @@ namespace GARTARO.PacketRequest.Core.BankPacketRequest
             var condition = new BankCondition()
             {
                 PersonTypeFolder = TemplateConditionHelper.GetPersonTypeByPerson(person),
-                ProcedureTypeFolder = procType != null ? TemplateConditionHelper.GetProcTypeFolder(procType) : ProcedureTypeFolder.Default,
-                BankRequestType = requestType != null ? TemplateConditionHelper.GetBankRequestType(requestType) : BankRequestType.Default
+                ProcedureTypeFolder = procType != null ? TemplateConditionHelper.GetProcTypeFolder(procType) : ProcedureTypeFolder.None,
+                BankRequestType = requestType != null ? TemplateConditionHelper.GetBankRequestType(requestType) : BankRequestType.None
             };
 
             return _documentProvider.IsAvailable(condition);
@@ -365,12 +362,12 @@ namespace GARTARO.PacketRequest.Core.BankPacketRequest
                     if (settings.IsAttachDebtorPassportCopy)
                     {
                         var docPath = _bridge.GetDebtorPassportPath();
-                        _bridge.SendStatisticToDatamart(DMStatisticSections.dmPDF_AttachDebtorPasport);
+                        _bridge.SendStatisticToDatamart(DMStatisticSections.BankPacketRequestSaveDocumentWithDebtorPassportCopy);
                     }
                     if (settings.IsAttachManagerPassportCopy)
                     {
                         var docPath = _bridge.GetManagerPassportPath();
-                        _bridge.SendStatisticToDatamart(DMStatisticSections.dmPDF_AttachManagerPasport);
+                        _bridge.SendStatisticToDatamart(DMStatisticSections.BankPacketRequestSaveDocumentWithManagerPassportCopy);
                     }
                 }
 
@@ -390,6 +387,19 @@ namespace GARTARO.PacketRequest.Core.BankPacketRequest
                 _log.Error($"Возникла ошибка при формировании запросов по банкам в {saveToPathInfo.Extension?.ToLower()}", ex);
             }
             return isSuccess;
+        }
+        /// <summary>
+        /// Appends the passport copies the settings ask for to every request saved as a separate PDF;
+        /// other outputs, and a failed save (null), get none.
+        /// </summary>
+        private void ProcessAttachments(IEnumerable<string> savedDocuments, SaveToPathInfo saveToPathInfo, PacketRequestSettings settings, Action<string> generationLogCallback)
+        {
+            if (savedDocuments == null || saveToPathInfo.SaveAsOne || saveToPathInfo.Extension?.ToUpper() != "PDF")
+                return;
+            if (settings.IsAttachDebtorPassportCopy)
+                AttachDocumentToPdfs(savedDocuments, _bridge.GetDebtorPassportPath, "копии паспорта должника", false, null, generationLogCallback);
+            if (settings.IsAttachManagerPassportCopy)
+                AttachDocumentToPdfs(savedDocuments, _bridge.GetManagerPassportPath, "копии паспорта управляющего", false, null, generationLogCallback);
         }
         #endregion
 

@@ -38,7 +38,7 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
                     if (aboutWhoRequest.HasDebtor)
                         measureText += isSpouseMale ? "ee " : "его ";
 
-                    measureText += GetSpouseText(true, isSpouseMale, false, Padezh.Rodit);
+                    measureText += GetSpouseText(true, isSpouseMale, false, Padezh.Genitive);
                 }
 
                 if (aboutWhoRequest.HasExSpouse)
@@ -63,7 +63,7 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
                         measureText += isSpouseMale ? "ee " : "его ";
 
                     measureText += GetSpouseText(false, isSpouseMale, aboutWhoRequest.HasMoreThenOneExSpouse,
-                        Padezh.Rodit);
+                        Padezh.Genitive);
                 }
             }
 

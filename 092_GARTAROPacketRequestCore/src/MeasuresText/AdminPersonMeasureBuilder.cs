@@ -38,7 +38,7 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
                     if (aboutWhoRequest.HasDebtor )
                         measureText += isSpouseMale ? " ee " : " его ";
 
-                    measureText += GetSpouseText(true, isSpouseMale, false, Padezh.Rodit);
+                    measureText += GetSpouseText(true, isSpouseMale, false, Padezh.Genitive);
                     // Without the debtor, each spouse phrase gets its own "должника" ending.
                     if (!aboutWhoRequest.HasDebtor)
                         measureText += " должника";
@@ -55,7 +55,7 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
                         measureText += ", а также в отношении ";
 
                     measureText += GetSpouseText(false, isSpouseMale, aboutWhoRequest.HasMoreThenOneExSpouse,
-                        Padezh.Rodit);
+                        Padezh.Genitive);
 
                     if (!aboutWhoRequest.HasDebtor)
                         measureText += " должника";

@@ -10,32 +10,32 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
     public static class MeasureBuilderFactory
     {
         /// <summary>
-        /// Returns null for types with no person wording, such as Bank or KommersantRequest, so
+        /// Returns null for types with no person wording, such as BankRequest or Other (Kommersant), so
         /// callers must check the result.
         /// </summary>
         public static IPacketRequestMeasureBuilder BuildPacketRequestMeasureBuilder(RequestTypeEnum requestType)
         {
             switch (requestType)
             {
-                case RequestTypeEnum.Rosreestr:
-                case RequestTypeEnum.RosreestrPropsActivity:
+                case RequestTypeEnum.RealEstate:
+                case RequestTypeEnum.NotificationInFederalRegistrationService:
                     return new RosreestrPersonMeasureBuilder();
-                case RequestTypeEnum.RequestAdministration: 
+                case RequestTypeEnum.Administration: 
                     return new AdminPersonMeasureBuilder();
-                case RequestTypeEnum.RequestUVM:
+                case RequestTypeEnum.UVM:
                     return new UVMPersonMeasureBuilder();
-                case RequestTypeEnum.RequestRosgvardiya:
+                case RequestTypeEnum.Regardie:
                     return new RosgvardiaPersonMeasureBuilder();
-                case RequestTypeEnum.Inspection:
-                case RequestTypeEnum.GIBDD:
-                case RequestTypeEnum.GimsRequest:
-                case RequestTypeEnum.Gosteh:
-                case RequestTypeEnum.EGRNRequestr:
-                case RequestTypeEnum.RequestBTI:
-                case RequestTypeEnum.RequestRosavia:
-                case RequestTypeEnum.PFTPersonPacketRequest:
+                case RequestTypeEnum.Account:
+                case RequestTypeEnum.Transport:
+                case RequestTypeEnum.GIMS:
+                case RequestTypeEnum.Gostekhnadzor:
+                case RequestTypeEnum.EGRN:
+                case RequestTypeEnum.BTI:
+                case RequestTypeEnum.Aviation:
+                case RequestTypeEnum.EGRN_FULL:
                     return new AboutPersonalItemMeasureBuilder();
-                case RequestTypeEnum.RequestROSPATENT:
+                case RequestTypeEnum.Rospatent:
                     return new RospatentPersonMeasureBuilder();
             }
 

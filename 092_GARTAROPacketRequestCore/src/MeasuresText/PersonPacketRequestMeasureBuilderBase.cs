@@ -15,48 +15,48 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
         /// Returns "супруг" in the given case, with "бывший" forms for ex-spouses.
         /// </summary>
         protected string GetSpouseText(bool isCurrent, bool isMale, bool isManyExSpouses = false,
-            Padezh padezh = Padezh.Rodit)
+            Padezh padezh = Padezh.Genitive)
         {
             // This value is kept only when padezh matches no case below.
             var resultText = "супруг";
             switch (padezh)
             {
-                case Padezh.Imen:
+                case Padezh.Nominative:
                     if (isManyExSpouses)
                         return "бывшие супруги";
                     resultText = isMale ? "супруг" : "супруга";
                     if (!isCurrent)
                         resultText = (isMale ? "бывший " : "бывшая ") + resultText;
                     break;
-                case Padezh.Rodit:
+                case Padezh.Genitive:
                     if (isManyExSpouses)
                         return "бывших супругов";
                     resultText = isMale ? "супруга" : "супруги";
                     if (!isCurrent)
                         resultText = (isMale ? "бывшего " : "бывшей ") + resultText;
                     break;
-                case Padezh.Tvorit:
+                case Padezh.Ablative:
                     if (isManyExSpouses)
                         return "бывшими супругами";
                     resultText = isMale ? "супругом" : "супругой";
                     if (!isCurrent)
                         resultText = (isMale ? "бывшим " : "бывшей ") + resultText;
                     break;
-                case Padezh.Datelit:
+                case Padezh.Dative:
                     if (isManyExSpouses)
                         return "бывшим супругам";
                     resultText = isMale ? "супругу" : "супруге";
                     if (!isCurrent)
                         resultText = (isMale ? "бывшему " : "бывшей ") + resultText;
                     break;
-                case Padezh.Predlog:
+                case Padezh.PrepositionalNoPreposition:
                     if (isManyExSpouses)
                         return "бывших супругах";
                     resultText = isMale ? "супруге" : "супруге";
                     if (!isCurrent)
                         resultText = (isMale ? "бывшем " : "бывшей ") + resultText;
                     break;
-                case Padezh.Vinit:
+                case Padezh.Accusative:
                     if (isManyExSpouses)
                         return "бывших супругов";
                     resultText = isMale ? "супруга" : "супругу";

@@ -34,7 +34,7 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
                     if (aboutWhoRequest.HasDebtor )
                         measureText += isSpouseMale ? " ee " : " его ";
 
-                    measureText += GetSpouseText(true, isSpouseMale, false, Padezh.Rodit);
+                    measureText += GetSpouseText(true, isSpouseMale, false, Padezh.Genitive);
                     if (!aboutWhoRequest.HasDebtor)
                         measureText += " должника";
                 }
@@ -52,7 +52,7 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
                         measureText += isSpouseMale ? " ee " : " его ";
 
                     measureText += GetSpouseText(false, isSpouseMale, aboutWhoRequest.HasMoreThenOneExSpouse,
-                        Padezh.Rodit);
+                        Padezh.Genitive);
 
                     if (!aboutWhoRequest.HasDebtor)
                         measureText += " должника";

@@ -27,7 +27,7 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
                 {
                     measureText += "должника";
                     measureText += isSpouseMale ? " и ee " : " и его ";
-                    measureText += GetSpouseText(true, isSpouseMale, false, Padezh.Rodit);
+                    measureText += GetSpouseText(true, isSpouseMale, false, Padezh.Genitive);
                 }
 
                 if (aboutWhoRequest.HasExSpouse)
@@ -37,7 +37,7 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
                     measureText += "должника";
                     measureText += isSpouseMale ? " и ee " : " и его ";
                     measureText += GetSpouseText(false, isSpouseMale, aboutWhoRequest.HasMoreThenOneExSpouse,
-                        Padezh.Rodit);
+                        Padezh.Genitive);
                 }
             }
 

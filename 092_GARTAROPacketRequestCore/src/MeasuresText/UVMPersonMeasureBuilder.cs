@@ -36,7 +36,7 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
                     if (aboutWhoRequest.HasDebtor && !aboutWhoRequest.HasExSpouse)
                         measureText += isSpouseMale ? "ee " : "его ";
 
-                    measureText += GetSpouseText(true, isSpouseMale, false, Padezh.Datelit);
+                    measureText += GetSpouseText(true, isSpouseMale, false, Padezh.Dative);
                 }
 
                 if (aboutWhoRequest.HasExSpouse)
@@ -53,7 +53,7 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
                         measureText += isSpouseMale ? "ee " : "его ";
 
                     measureText += GetSpouseText(false, isSpouseMale, aboutWhoRequest.HasMoreThenOneExSpouse,
-                        Padezh.Datelit);
+                        Padezh.Dative);
                 }
             }
 

@@ -87,7 +87,7 @@ namespace GARTARO.PacketRequest.Core.RequestSettings
                     // even when it is zero or less.
                     if (requestSettingsEditForm.CalendarDays > 0)
                         _statisticBridge.DoSendStatistic(Interop
-                            .Datamart.DMStatisticSections.DocManagerExchangeHelper_RequestSettings_TextBoxDays_TextChanged
+                            .Datamart.DMStatisticSections.RequestEditFormOk
                             .ToString());
 
                     setting.CalendarDays = requestSettingsEditForm.CalendarDays;

@@ -77,7 +77,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
         /// <param name="request">Экземпляр <see cref="RequestInfo"/></param>
         /// <param name="aboutWhoRequest">Экземпляр <see cref="AboutWhoRequest"/>, который учавствует как накопитель<remarks>Default == null</remarks></param>
         /// <returns>Экземпляр <see cref="AboutWhoRequest"/></returns>
-        internal static AboutWhoRequest GetAboutWhoRequest(RequestInfo request,
+        internal static AboutWhoRequest GetAboutWhoRequest(this RequestInfo request,
             AboutWhoRequest aboutWhoRequest = null)
         {
             if (aboutWhoRequest == null)

@@ -29,7 +29,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             saveToPathInfo.PathToSave = saveToPathInfo.PathToSave.Replace("/", "\\").Trim();
         }
 
-        internal static Dictionary<string, string> GetDocFileNameToContent(DebtorInfo debtor, RequestInfo[] requestsInfoArray, SaveToPathInfo saveToPathInfo, string shortProcedureName, string headerForWord, string styles)
+        internal static Dictionary<string, string> GetDocFileNameToContent(this DebtorInfo debtor, RequestInfo[] requestsInfoArray, SaveToPathInfo saveToPathInfo, string shortProcedureName, string headerForWord, string styles)
         {
             var fileDocNameContentDictionary = new Dictionary<string, string>();
 
@@ -81,7 +81,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             return fileDocNameContentDictionary;
         }
 
-        internal static string GetShortProcedureName(ManagerProcedureInfo managerProcedureInfo)
+        internal static string GetShortProcedureName(this ManagerProcedureInfo managerProcedureInfo)
         {
             if (managerProcedureInfo == null)
                 return null;
@@ -178,7 +178,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             return GetDocFileName(predicate, debtorPart, personPart, shortProcedureName);
         }
 
-        internal static string GetDocFileNameForZip(DebtorInfo debtorInfo, RequestInfo requestInfo)
+        internal static string GetDocFileNameForZip(this DebtorInfo debtorInfo, RequestInfo requestInfo)
         {
             var predicate = GetPredicateForSingle(requestInfo);
             var debtorPart = GetDebtorPart(debtorInfo);
@@ -276,7 +276,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
         /// <summary>
         /// Предикат для одного запроса (боевой)
         /// </summary>
-        internal static string GetPredicateForSingle(RequestInfo requestInfo)
+        internal static string GetPredicateForSingle(this RequestInfo requestInfo)
         {
             switch (requestInfo.Type)
             {

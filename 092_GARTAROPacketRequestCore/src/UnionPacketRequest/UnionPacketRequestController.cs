@@ -109,9 +109,9 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             var debtor = _debtorDAO.GetDebtorById(_bridge.DebtorId);
             foreach (var requestInfo in requestInfos)
             {
-                if (requestInfo.Type.GetRequestTypeEnum() == RequestTypeEnum.NaloginspektsiyaClaim)
+                if (requestInfo.Type.GetRequestTypeEnum() == RequestTypeEnum.Debtor)
                 {
-                    // For a tax-inspection claim the debtor is the receiver, so exactly one mail
+                    // For a request to the debtor the debtor is the receiver, so exactly one mail
                     // is made and requestInfo.Receivers is ignored. Other request types get one
                     // mail per receiver.
                     var orgInfo = new OrganizationInfo
@@ -141,7 +141,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             var debtor = _debtorDAO.GetDebtorById(_bridge.DebtorId);
             foreach (var requestInfo in requests)
             {
-                if (requestInfo.req.Type.GetRequestTypeEnum() == RequestTypeEnum.NaloginspektsiyaClaim)
+                if (requestInfo.req.Type.GetRequestTypeEnum() == RequestTypeEnum.Debtor)
                 {
                     var orgInfo = new OrganizationInfo
                     {
@@ -175,16 +175,14 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
         {
             var mail = new MailOutInfo();
             var requestType = requestInfo.Type.GetRequestTypeEnum();
-            // A tax-inspection claim is stored in outgoing mail as an ordinary information
-            // request. The original type is still used above to choose the receiver.
-            mail.RequestType = requestType == RequestTypeEnum.NaloginspektsiyaClaim ? RequestTypeEnum.Information : requestType;
+            mail.RequestType = requestType;
             var requestObj  = requestInfo.GetAboutWhoRequest();
             mail.DocumentName = requestInfo.GetMailOutName(null);
             mail.MailNumber = requestInfo.MailOutNumber;
             mail.PacketRequestPersons = requestInfo.PersonList;
 
             // This is the fallback when no one in the request is the debtor, a spouse or a child.
-            MeasureReportType measureType = MeasureReportType.NoExSpouseNoDebtorNoChild;
+            MeasureReportType measureType = MeasureReportType.None;
             if (requestObj.HasChild)
             {
                 // With children, the type depends on whether the debtor is included and which
@@ -192,49 +190,49 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
                 // is ChildAndCExSpousesAndDebtor even if there is no ex-spouse.
                 if (requestObj.HasDebtor)
                     if (requestObj.HasCurrentSpouse && requestObj.HasExSpouse)
-                        measureType = MeasureReportType.ChildSpousesDebtor;
+                        measureType = MeasureReportType.Union;
                     else if (!requestObj.HasCurrentSpouse)
-                        measureType = MeasureReportType.ChildAndCExSpousesAndDebtor;
+                        measureType = MeasureReportType.DebtorAndFormerAndChild;
                     else
-                        measureType = MeasureReportType.ChildAndCSpouseAndDebtor;
+                        measureType = MeasureReportType.DebtorAndSpouseAndChild;
                 else 
                     if (!requestObj.HasCurrentSpouse && !requestObj.HasExSpouse)
-                        measureType = MeasureReportType.ChildNoSpouseNoDebtor;
+                        measureType = MeasureReportType.Child;
                     else
                         if (!requestObj.HasCurrentSpouse)
-                            measureType = MeasureReportType.ChildAndCExSpouses;
+                            measureType = MeasureReportType.FormerAndChild;
                         else
-                            measureType = MeasureReportType.ChildAndCSpouse;
+                            measureType = MeasureReportType.SpouseAndChild;
             }
             else
             {
                 // Without children, the first matching rule wins, so the debtor with both spouses
                 // comes before the single-spouse cases. The debtor alone keeps the fallback type.
                 if (requestObj.HasDebtor && requestObj.HasCurrentSpouse && requestObj.HasExSpouse)
-                    measureType = MeasureReportType.OnlyDebtorAndCSpouseAndExSpouse;
+                    measureType = MeasureReportType.DebtorAndSpouseAndFormer;
                 else if (requestObj.HasDebtor && requestObj.HasExSpouse)
-                    measureType = MeasureReportType.OnlyDebtorAndExSpouse;
+                    measureType = MeasureReportType.DebtorAndFormer;
                 else if (requestObj.HasDebtor && requestObj.HasCurrentSpouse)
-                    measureType = MeasureReportType.OnlyDebtorAndCSpouse;
+                    measureType = MeasureReportType.DebtorAndSpouse;
                 else if (!requestObj.HasDebtor && requestObj.HasExSpouse)
-                    measureType = MeasureReportType.OnlyExSpouse;
+                    measureType = MeasureReportType.Former;
                 else if (!requestObj.HasDebtor && requestObj.HasCurrentSpouse)
-                    measureType = MeasureReportType.OnlySpouse;
+                    measureType = MeasureReportType.Spouse;
             }
             mail.MeasureReportType = measureType;
             // These types, and a single ex-spouse, take their text from the bridge by fixed
             // wording. Everything else uses a builder for the request type, and falls back to the
             // bridge when no builder exists.
-            if (measureType == MeasureReportType.OnlyCurentSpouseAndChildren ||
-                measureType == MeasureReportType.OnlyDebtorAndChildren ||
-                measureType == MeasureReportType.OnlyDebtorAndChildrenAndCurrentSpouse ||
-                (measureType == MeasureReportType.OnlyExSpouse && !requestObj.HasMoreThenOneExSpouse))
+            if (measureType == MeasureReportType.SpouseAndChild ||
+                measureType == MeasureReportType.DebtorAndChild ||
+                measureType == MeasureReportType.DebtorAndSpouseAndChild ||
+                (measureType == MeasureReportType.Former && !requestObj.HasMoreThenOneExSpouse))
                 mail.ReportString = _bridge.GetMeasureText(
                     mail.RequestType,
                     receiver.OrgInfo.Title,
                     mail.DocumentName,
                     measureType,
-                    debtor.Sex);
+                    debtor.Sex, false);
             else
             {
                 var measureBuilder = MeasureBuilderFactory.BuildPacketRequestMeasureBuilder(mail.RequestType);
@@ -249,7 +247,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
                         receiver.OrgInfo.Title, 
                         mail.DocumentName,
                         measureType,
-                        debtor.Sex);
+                        debtor.Sex, false);
             }
             
             mail.RecipientName = receiver.OrgInfo.Title;
@@ -257,8 +255,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             mail.RecipientAddress = receiver.OrgInfo.Address;
             mail.IncludeReport = requestInfo.Type.IsNeedShowInReport();
             mail.SendDate = _bridge.DateTimeNow;
-            // The settings are keyed by the numeric value of the request type after the tax-claim
-            // substitution.
+            // The settings are keyed by the numeric value of the request type.
             var repRecType = (short) mail.RequestType;
 
             var setting = _settingsDAO.GetByRequestType(repRecType);
@@ -361,13 +358,13 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             switch (markName)
             {
                 case PRINT_MARK:
-                    _bridge.SendStatisticToDatamart(DMStatisticSections.dmsPrintPreambleOfPacketRequest);
+                    _bridge.SendStatisticToDatamart(DMStatisticSections.PacketRequestPrint);
                     break;
                 case SAVE_AS_DOC_MARK:
-                    _bridge.SendStatisticToDatamart(DMStatisticSections.dmsSavePreambleOfPacketRequestAsWordFile);
+                    _bridge.SendStatisticToDatamart(DMStatisticSections.PacketRequestEdit);
                     break;
                 case SAVE_AS_PDF_MARK:
-                    _bridge.SendStatisticToDatamart(DMStatisticSections.dmsSavePreambleOfPacketRequestAsPdfFile);
+                    _bridge.SendStatisticToDatamart(DMStatisticSections.DebtorPacketRequestSavePDF);
                     break;
                 case PERSON_LIST_FOCUSED_MARK:
                     _bridge.SendStatisticToDatamart(DMStatisticSections.dmsNameOfPacketRequestReceiversIsFilledInLookup);
@@ -376,17 +373,17 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
                     _bridge.SendStatisticToDatamart(DMStatisticSections.dmFamilyOfDebtorHaveChildList);
                     break;
                 case SAVE_AS_ZIP:
-                    _bridge.SendStatisticToDatamart(DMStatisticSections.dmsSavePreambleOfPacketRequestAsZipArchive);
+                    _bridge.SendStatisticToDatamart(DMStatisticSections.UnionPacketRequestSaveAsZip);
                     break;
                 case TWO_REQUEST_ADDRESS:
-                    _bridge.SendStatisticToDatamart(DMStatisticSections.dmsClickCheckBoxSendPacketRequestToTwoAddress);
+                    _bridge.SendStatisticToDatamart(DMStatisticSections.RegistrationAndFactAddressCheckedPacketRequest);
                     break;
                 case TWO_REQUEST_ADDRESS_AND_ADD_TO_TEXT:
                     _bridge.SendStatisticToDatamart(
-                        DMStatisticSections.dmsClickCheckBoxSendPacketRequestToTwoAddressWithAddToText);
+                        DMStatisticSections.RegistrationAndFactAddressAndAddToTextCheckedPacketRequest);
                     break;
                 case CLICK_SEND_RPSS:
-                    _bridge.SendStatisticToDatamart(DMStatisticSections.dmsClickButtonSendRequestViaMirenor);
+                    _bridge.SendStatisticToDatamart(DMStatisticSections.ClickSendPacketRequestByRPSS);
                     break;
                 default:
                     // An unknown mark is only logged. No statistic is sent.
@@ -580,7 +577,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
                 {
                     // A divorce certificate record is created when one is missing, so that a
                     // divorce date can be stored for the death update.
-                    dbSpouse.DivorceCert = new CertificateInfo(CertificateType.WordDivorceCertificate);
+                    dbSpouse.DivorceCert = new CertificateInfo(CertificateType.Divorce);
                 }
                 dbSpouse.DivorceCert.Date = spouseInfo.DivorceCertificate.Date;
             }
@@ -612,8 +609,8 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             {
                 PersonTypeFolder = requestInfo.GetPersonTypeByRequest(),
                 ProcedureTypeFolder = procType != null ? 
-                    procType.GetProcTypeFolder() : ProcedureTypeFolder.Default,
-                RegulationOrgType = requestInfo.Type?.GetRegulationOrgType() ?? RegulationOrgType.Default,
+                    procType.GetProcTypeFolder() : ProcedureTypeFolder.None,
+                RegulationOrgType = requestInfo.Type?.GetRegulationOrgType() ?? RegulationOrgType.None,
             };
             return _documentProvider.GetBody(condition);
         }
@@ -633,8 +630,8 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             {
                 PersonTypeFolder = person.GetPersonTypeByPerson(),
                 ProcedureTypeFolder = procType != null ? 
-                        procType.GetProcTypeFolder() : ProcedureTypeFolder.Default,
-                    RegulationOrgType = requestType?.GetRegulationOrgType() ?? RegulationOrgType.Default
+                        procType.GetProcTypeFolder() : ProcedureTypeFolder.None,
+                    RegulationOrgType = requestType?.GetRegulationOrgType() ?? RegulationOrgType.None
             };
             return _documentProvider.IsAvailable(condition);
         }
@@ -689,7 +686,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
                     "свидетельства о заключении брака", generationLogCallback, false);
 
                 SendSpouseDocumentStatisticsToDatamart(getFileNameFunc, requestsInfoArray,
-                    DMStatisticSections.dmFamilyOfDebtorFillMarriageDocScan);
+                    DMStatisticSections.PacketRequestWithMarriageDivorceCertScan);
             }
 
             // This is the same setting as the marriage block. With it on, divorce certificates are
@@ -714,7 +711,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
 
                 // Divorce scans are counted under the same statistics section as marriage scans.
                 SendSpouseDocumentStatisticsToDatamart(getFileNameFunc, requestsInfoArray,
-                    DMStatisticSections.dmFamilyOfDebtorFillMarriageDocScan);
+                    DMStatisticSections.PacketRequestWithMarriageDivorceCertScan);
             }
 
             if (settings.IsAttachDeathInfo & needAttachment)
@@ -732,7 +729,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
                     "свидетельства о смерти супруга", generationLogCallback, false);
 
                 SendSpouseDocumentStatisticsToDatamart(getFileNameFunc, requestsInfoArray,
-                    DMStatisticSections.dmFamilyOfDebtorFillDeathDocScan);
+                    DMStatisticSections.PacketRequestWithDeathSpouseCertScan);
             }
             // The result maps each original PDF path to its temporary copy. Only copies that exist
             // are included, and a missing temporary folder gives an empty map.
@@ -896,7 +893,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
                 return false;
             }
             
-            _bridge.SendStatisticToDatamart(DMStatisticSections.dmClickButtonSendRequestViaMirenorAndChooseCertificate);
+            _bridge.SendStatisticToDatamart(DMStatisticSections.SendSignedPacketRequestByRPSS);
             try
             {
                 logCallback("Подписываем документы...");

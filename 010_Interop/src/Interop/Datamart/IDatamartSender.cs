@@ -592,6 +592,9 @@ namespace Interop.Datamart
         /// Last member. Because values are assigned by counting, a new action appended after this
         /// one takes the next value automatically.
         /// </summary>
-        ManagerAppRMRSOpened
+        ManagerAppRMRSOpened,
+        // packet requests: the recipients' names filled from the lookup, the debtor's children chosen
+        dmsNameOfPacketRequestReceiversIsFilledInLookup,
+        dmFamilyOfDebtorHaveChildList
     }
 }
