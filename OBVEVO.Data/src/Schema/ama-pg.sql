@@ -1676,3 +1676,11 @@ CREATE TABLE acap_statement (
     datetime_created         timestamp,
     claim_sum                numeric(19,4) NOT NULL DEFAULT 0
 );
+
+-- ===== Reply periods of requests (GARTARO.PacketRequest.Data RequestSettingsDAO) ===============
+-- request_type holds OBVEVO.Domain.PacketRequest.RequestTypeEnum (as MailOut.type_request does).
+CREATE TABLE PacketRequestSettings (
+    setting_id    serial PRIMARY KEY,
+    request_type  smallint NOT NULL,
+    calendar_days smallint NOT NULL DEFAULT 0
+);
