@@ -1684,3 +1684,8 @@ CREATE TABLE PacketRequestSettings (
     request_type  smallint NOT NULL,
     calendar_days smallint NOT NULL DEFAULT 0
 );
+
+-- ===== Access functions in given SQL ============================================================
+-- IIf(condition, a, b) of the Access dialect, as the packet-request debtor query (PacketRequestDAO) writes it.
+CREATE FUNCTION iif(condition boolean, if_true anyelement, if_false anyelement) RETURNS anyelement
+    LANGUAGE sql IMMUTABLE AS $$ SELECT CASE WHEN condition THEN if_true ELSE if_false END $$;
