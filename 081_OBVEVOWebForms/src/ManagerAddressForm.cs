@@ -55,7 +55,7 @@ namespace OBVEVO.WebForms
         #endregion
 
         #region Members
-        private static ILog _log = LogManager.GetLogger(typeof(ManagerAddressForm));
+        private static log4net.ILog _log = LogManager.GetLogger(typeof(ManagerAddressForm));
 
         private void KeyPressEvent(object sender, PreviewKeyDownEventArgs e)
         {

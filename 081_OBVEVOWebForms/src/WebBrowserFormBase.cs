@@ -97,7 +97,7 @@ namespace OBVEVO.WebForms
         /// </summary>
         public string GetTextToPadezh(string text, string padezh)
         {
-            return StringUtils.GetTextToPadezh(text, (Padezh)Enum.Parse(typeof(Padezh), padezh));
+            return GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(text, (Padezh)Enum.Parse(typeof(Padezh), padezh));
         }
 
         #region Внутренние методы конструктора и десруктора

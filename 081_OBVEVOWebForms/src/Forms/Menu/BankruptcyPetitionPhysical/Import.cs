@@ -10,7 +10,6 @@ using OBVEVO.Domain.Creditor;
 using OBVEVO.Domain.Debtor;
 using OBVEVO.Domain.Manager;
 using OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization;
-using OBVEVO.UIBase.Items;
 using OBVEVO.WebForms.BankruptcyPetitionPhysical;
 using OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical.Serialization;
 using System;
