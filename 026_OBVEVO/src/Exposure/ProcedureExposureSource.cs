@@ -1,7 +1,7 @@
 namespace Exposure
 {
     using gartaro.datamart;
-    using gartaro.datamart.Client;
+    using static gartaro.datamart.Client;
     using Newtonsoft.Json;
     using OBVEVO.Data;
     using OBVEVO.Data.BO;

@@ -3,7 +3,7 @@ using log4net;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.DBCommon;
+using static OBVEVO.Data.DBCommon;
 using System;
 using System.Collections.Generic;
 using System.Data;

@@ -4,7 +4,7 @@ using System.Linq;
 using System.Security.Cryptography;
 using System.Text;
 using System.Xml.Schema;
-using gartaro.datamart.Client;
+using static gartaro.datamart.Client;
 using App.EstateExport;
 using Ionic.Zip;
 using OBVEVO.DataExchange.DatamartExport.Xml;

@@ -1,6 +1,6 @@
 namespace OBVEVO.DataExchange.LivingWage
 {
-    using GARTARO.Data;
+    using OBVEVO.Data;
     using global::Interop.Datamart;
     using gartaro.datamart;
     using OBVEVO.Common;

@@ -13,7 +13,7 @@ namespace OBVEVO.DataExchange.Procedures
     {
         public List<Procedure> GetProcedures(ManagerDS.ManagerRow managerRow)
         {
-            ManagerProcedureDS managerProceduresDS = BO.ManagerProcedureBO.GetByManagerId(managerRow.manager_id);
+            ManagerProcedureDS managerProceduresDS = OBVEVO.Data.BO.ManagerProcedureBO.GetByManagerId(managerRow.manager_id);
             // With no cases for this manager, the query for all debtor INNs is skipped.
             if (managerProceduresDS.ManagerProcedure.Count == 0)
                 return new List<Procedure>();

@@ -63,7 +63,7 @@ namespace OBVEVO.DataExchange.Procedures
             foreach (AMAdmClient.ProcedureStart item in procStarts)
             {
                 // Records without a debtor INN are dropped before any other filtering.
-                if(String.IsNullOrEmpty(item.Идентифицирующие_реквизиты_должника.ИНН))
+                if(String.IsNullOrEmpty(item.ИНН))
                 {
                     continue;
                 }
@@ -192,10 +192,10 @@ namespace OBVEVO.DataExchange.Procedures
             return new Procedure
             {
                 CaseNumber = row.CaseNumber,
-                DebtorName = row.Должник.Наименование,
-                Inn = row.Идентифицирующие_реквизиты_должника.ИНН,
-                Snils = row.Идентифицирующие_реквизиты_должника.СНИЛС,
-                Ogrn = row.Идентифицирующие_реквизиты_должника.ОГРН,
+                DebtorName = row.Наименование,
+                Inn = row.ИНН,
+                Snils = row.СНИЛС,
+                Ogrn = row.ОГРН,
 
                 InAma = false,
                 IsActive=true,

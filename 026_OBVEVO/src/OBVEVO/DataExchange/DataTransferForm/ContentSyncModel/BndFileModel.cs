@@ -64,7 +64,7 @@ namespace OBVEVO.DataExchange.DataTransferForm.ContentSyncModel
         /// <summary>
         /// Fully qualified because the property shares its name with the type АУ.
         /// </summary>
-        public AMA.DataExchange.DataTransferForm.ContentSyncModel.АУ АУ
+        public OBVEVO.DataExchange.DataTransferForm.ContentSyncModel.АУ АУ
         {
             get => this.manager;
             set => this.manager = value;
