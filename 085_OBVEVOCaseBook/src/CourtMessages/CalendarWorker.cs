@@ -4,10 +4,10 @@ using System.Text;
 using GARTARO.Domain;
 using System.Linq;
 using OBVEVO.Data.BO;
-using GARTARO.Domain.Enums;
-using OBVEVO.Data.DBCommon;
+using static OBVEVO.Data.DBCommon;
 using log4net;
 using OBVEVO.Common;
+using OBVEVO.DataExchange;
 
 namespace OBVEVO.CaseBook.CourtMessages
 {

@@ -5,15 +5,14 @@ using System.Security.Cryptography;
 using System.Text;
 using System.Xml.Schema;
 using Ionic.Zip;
-using OBVEVO.CaseBook.Domain;
-using OBVEVO.CaseBook.Domain.DataTransfer;
 using OBVEVO.CaseBook.Exceptions;
 using OBVEVO.CaseBook.Report.Xml;
-using OBVEVO.CaseBook.Structures;
 using OBVEVO.CaseBook.Xml;
 using OBVEVO.Domain.Debtor;
-using gartaro.datamart.Client;
+using static gartaro.datamart.Client;
+using Exception = System.Exception;
 using Manager = gartaro.datamart.Client.Manager;
+using OBVEVO.DataExchange;
 
 namespace OBVEVO.CaseBook.DatamartExport
 {
@@ -33,7 +32,7 @@ namespace OBVEVO.CaseBook.DatamartExport
             var debtorInfo = procedureInfo.DebtorInfo;
 
             UploadInfo uploadInfo = new UploadInfo();
-            uploadInfo.AmaVersion = amaVersion;
+            uploadInfo.GartaroVersion = amaVersion;
 
             uploadInfo.manager = new Manager() {
                 name = managerInfo.FirstName,
@@ -139,9 +138,9 @@ namespace OBVEVO.CaseBook.DatamartExport
                     }
 
                     if (do_km) {
-                        var oXmlBuilder = new kolmon.Km_XmlBuilder();
+                        var oXmlBuilder = new Km_XmlBuilder();
                         try {
-                            byte[] operInfoXmlData = oXmlBuilder.Create_Km_Xml(procedureInfo.ManProcID);
+                            byte[] operInfoXmlData = oXmlBuilder.GetXml(procedureInfo.ManProcID);
                             zip.AddEntry("km.xml", operInfoXmlData);
                         } catch (XmlValidationResultException vrKmXmlException) {
                             LogValidationException(procedureInfo, vrKmXmlException, "КМ");

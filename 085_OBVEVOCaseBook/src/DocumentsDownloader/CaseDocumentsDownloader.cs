@@ -7,7 +7,6 @@ using System.Net;
 using OBVEVO.CaseBook.Utility;
 using System.Collections.Generic;
 using System.ServiceModel;
-using OBVEVO.PDF.Utils.Parser;
 using GARTARO.Domain;
 using OBVEVO.Data;
 

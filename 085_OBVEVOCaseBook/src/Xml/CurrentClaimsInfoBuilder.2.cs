@@ -5,8 +5,6 @@ using OBVEVO.CaseBook.Exceptions;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.Repository;
-using OBVEVO.DBHelpers;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -15,9 +13,10 @@ using System.Text;
 using System.Xml;
 using System.Xml.Schema;
 using System.Xml.Serialization;
-using static OBVEVO.CaseBook.Enums;
 using static OBVEVO.Common.StringUtils;
 using static OBVEVO.Data.DBCommon;
+using OBVEVO.DataExchange.DatamartExport.Xml;
+using OBVEVO.DataExchange.Xml;
 
 namespace OBVEVO.CaseBook.Xml
 {
@@ -114,8 +113,8 @@ namespace OBVEVO.CaseBook.Xml
 	        {
                 // Only registry rows whose queue lies between ConfirmedClaim and FinancedClaim
                 // inclusive are exported; the rest are skipped before any contact lookup.
-                if (registryRow.queue < (int)ClaimQueue.ConfirmedClaim ||
-                    registryRow.queue > (int)ClaimQueue.FinancedClaim)
+                if (registryRow.queue < (int)CreditorRegistryQueueType.EleventhQueue ||
+                    registryRow.queue > (int)CreditorRegistryQueueType.ThirdQueueWithoutRights)
                     continue;
                 
                 Кредитор кредиторInfo = null;

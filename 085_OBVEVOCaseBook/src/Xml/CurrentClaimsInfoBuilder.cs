@@ -15,15 +15,17 @@ using Newtonsoft.Json;
 using OBVEVO.CaseBook.Exceptions;
 using GARTARO.Domain;
 using OBVEVO.CaseBook.DatamartExport;
+using OBVEVO.DataExchange.DatamartExport.Xml;
+using OBVEVO.DataExchange.Xml;
 
 namespace OBVEVO.CaseBook.Xml
 {
     /// <summary>
     /// Класс для получения XML по типу сообщения "Текущая информация о конкурсной массе"
     /// </summary>
-    internal class CurrentClaimsInfoBuilder
+    internal class Km_XmlBuilder
     {
-        private static readonly ILog LOG = LogManager.GetLogger(typeof(GARTARO.CaseBook.Xml.CurrentClaimsInfoBuilder));
+        private static readonly ILog LOG = LogManager.GetLogger(typeof(Km_XmlBuilder));
 
         /// <summary>
         /// Получение XML сообщения по типу "Текущая информация о конкурсной массе"

@@ -4,7 +4,7 @@ using System.Data.SqlClient;
 using System.Linq;
 
 using OBVEVO.Data;
-using OBVEVO.Data.DBCommon;
+using static OBVEVO.Data.DBCommon;
 using OBVEVO.Data.BO;
 
 

@@ -6,6 +6,7 @@
     using OBVEVO.CaseBook.Xml;
     using System.Web.Script.Serialization;
     using OBVEVO.Data.BO.Mail;
+    using OBVEVO.DataExchange.Xml;
 
     namespace OBVEVO.CaseBook.Report.Xml
     {

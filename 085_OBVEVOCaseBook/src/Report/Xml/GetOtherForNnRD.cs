@@ -5,6 +5,7 @@ using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Data.BO.FA;
+using OBVEVO.DataExchange.Xml;
 
 namespace OBVEVO.CaseBook.Report.Xml
 {

@@ -1,7 +1,6 @@
 using GARTARO.Data.CS.DebitorDebt.Model;
 using GARTARO.Domain;
 using GARTARO.Domain.DebtorDebt;
-using GARTARO.PersonalProperty.Core.Interfaces;
 using log4net;
 using Newtonsoft.Json;
 using OBVEVO.CaseBook.DatamartExport.Xml.Models.PersonalProperty;

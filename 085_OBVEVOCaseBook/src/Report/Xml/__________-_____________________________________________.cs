@@ -1,9 +1,9 @@
 using System;
 using System.Xml.Serialization;
 using OBVEVO.Domain;
-using GARTARO.Data.CS.ImportBankStatement.Model;
-using GARTARO.Data;
 using OBVEVO.Data;
+using OBVEVO.DataExchange.Xml;
+using static OBVEVO.Data.DBCommon;
 
 namespace OBVEVO.CaseBook.Report.Xml
 {
@@ -28,10 +28,10 @@ namespace OBVEVO.CaseBook.Report.Xml
             // The date is stored as a nullable DateTime and exposed as a string, so XML reads and
             // writes go through the shared date helper rather than the serializer's own DateTime
             // format.
-            get { return OBVEVO.CaseBook.Xml.XMLModelDateHelper.GetDateString(Дата_отчетаField); }
+            get { return OBVEVO.DataExchange.Xml.XMLModelDateHelper.GetDateString(Дата_отчетаField); }
             // Incoming text is parsed by the helper, so whatever it returns for empty or
             // unparsable input becomes the stored date.
-            set { Дата_отчетаField = OBVEVO.CaseBook.Xml.XMLModelDateHelper.SetDate(value); }
+            set { Дата_отчетаField = OBVEVO.DataExchange.Xml.XMLModelDateHelper.SetDate(value); }
         }
         /// <summary>
         /// Тип процедуры

@@ -5,6 +5,7 @@ using System.Security.Cryptography;
 using System.Text;
 using System.Xml.Schema;
 using static gartaro.datamart.Client;
+using Exception = System.Exception;
 using App.EstateExport;
 using Ionic.Zip;
 using OBVEVO.DataExchange.DatamartExport.Xml;
@@ -31,7 +32,7 @@ namespace OBVEVO.DataExchange.DatamartExport {
             // procedureInfo.DebtorInfo must not be null. Its fields are read with no checks.
             DebtorInfo debtorInfo = procedureInfo.DebtorInfo;
             var uploadInfo = new UploadInfo();
-            uploadInfo.AmaVersion = amaVersion;
+            uploadInfo.GartaroVersion = amaVersion;
 
             uploadInfo.manager = new Manager {
                 name = managerInfo.FirstName,

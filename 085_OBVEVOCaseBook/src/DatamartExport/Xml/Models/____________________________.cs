@@ -1,6 +1,5 @@
 using OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewModels;
 using OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewModels.BankruptEstateData;
-using OBVEVO.CaseBook.Report.Sections;
 using OBVEVO.CaseBook.Report.Xml;
 using System.Collections.Generic;
 

@@ -1,4 +1,3 @@
-using OBVEVO.CaseBook.DatamartExport.Xml.CaseModels;
 
 namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewModels
 {

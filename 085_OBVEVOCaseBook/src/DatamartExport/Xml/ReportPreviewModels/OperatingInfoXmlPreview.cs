@@ -1,9 +1,7 @@
 using System;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.CaseBook.DatamartExport.Xml.CaseModels;
 using OBVEVO.Model;
-using OBVEVO.Model.Common;
 using OBVEVO.CaseBook.Xml;
 using System.Linq;
 using OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService;

@@ -6,6 +6,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Web.Script.Serialization;
+using OBVEVO.DataExchange.Xml;
 
 namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
 {

@@ -1,7 +1,6 @@
 using OBVEVO.CaseBook.Xml;
 using OBVEVO.Data;
 using OBVEVO.Model;
-using OBVEVO.Model.Common;
 
 
 namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewModels.CurrentCreditorData
