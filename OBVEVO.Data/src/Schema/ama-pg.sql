@@ -1271,12 +1271,15 @@ CREATE TABLE MailRegistry (
 
 -- ===== DataSet family: Manager ===============================================================
 CREATE TABLE Header (
-    document_id uuid NOT NULL,
-    dont_use_logo text,
+    manager_id uuid NOT NULL,
+    document_id uuid,
+    dont_use_logo boolean,
     logo text,
-    logo_image text,
-    logo_zoom text,
-    PRIMARY KEY (document_id)
+    logo_image bytea,
+    logo_zoom bigint,
+    logo_width bigint,
+    logo_height bigint,
+    PRIMARY KEY (manager_id)
 );
 CREATE TABLE Logs (
     act_event text,
@@ -1287,7 +1290,7 @@ CREATE TABLE Logs (
 );
 ALTER TABLE UserList ADD COLUMN accesslevel integer;
 ALTER TABLE UserList ADD COLUMN account_summary_settings text;
-ALTER TABLE UserList ADD COLUMN data_exchange_finish text;
+ALTER TABLE UserList ADD COLUMN data_exchange_finish timestamp;
 ALTER TABLE UserList ADD COLUMN data_exchange_settings text;
 ALTER TABLE UserList ADD COLUMN email text;
 ALTER TABLE UserList ADD COLUMN fullname text;
@@ -1396,7 +1399,7 @@ CREATE TABLE ManagerProcedureTeam (
     doc_number text,
     expiration_date timestamp,
     expiration_desc text,
-    expiration_type text,
+    expiration_type integer,
     firstname text,
     founding_source text,
     fullname text,
@@ -1414,7 +1417,7 @@ CREATE TABLE ManagerProcedureTeam (
     payment_on_day_off text,
     payment_type integer,
     queue integer,
-    regularity text,
+    regularity bigint,
     starting_date timestamp,
     team_id uuid NOT NULL,
     terminated_date timestamp,
@@ -1425,7 +1428,7 @@ ALTER TABLE ProcedureList ADD COLUMN managertitle text;
 ALTER TABLE ProcedureList ADD COLUMN padezh_name text;
 CREATE TABLE Suggestion (
     custom boolean,
-    id_suggestion text,
+    id_suggestion uuid PRIMARY KEY,
     suggestion_text text
 );
 
@@ -1697,3 +1700,35 @@ CREATE TABLE ItemListCreditorClaim (
     claim_id uuid REFERENCES CreditorClaim (claim_id),
     PRIMARY KEY (item_id, claim_id)
 );
+-- ===== BO part A: managers, users, procedures =================================================
+-- When the user last switched to a procedure (ManagerProcedureBO.UpdateAMAProcedureSwitchDate;
+-- the closing of long-unused procedures reads it).
+ALTER TABLE ManagerProcedure ADD COLUMN gartaro_procedure_switch_date timestamp;
+-- The hash of the file last sent to the data mart for a procedure (DataExchangeBO.UpdateDataMartFileHash).
+ALTER TABLE DataExchange ADD COLUMN datamart_file_hash text;
+-- The news the program received (NewsBO; news_id is the object_id of its message).
+CREATE TABLE News (
+    news_id uuid PRIMARY KEY,
+    title text,
+    content text,
+    is_voting boolean
+);
+-- The debtors a manager has had (ManagerDeptorBO).
+CREATE TABLE ManagerDeptor (
+    manager_id uuid NOT NULL,
+    deptor_id uuid NOT NULL,
+    PRIMARY KEY (manager_id, deptor_id)
+);
+-- The links of a procedure (LinkBO; link_type is OBVEVO.Common.LinkTypes).
+CREATE TABLE ProcedureLink (
+    manproc_id uuid NOT NULL,
+    link_type integer NOT NULL,
+    PRIMARY KEY (manproc_id, link_type)
+);
+-- The journal of the users' actions (LogsBO, LogsController): who did it, to which record, with which file.
+ALTER TABLE Logs ADD COLUMN log_id uuid PRIMARY KEY;
+ALTER TABLE Logs ADD COLUMN user_id uuid;
+ALTER TABLE Logs ADD COLUMN table_name text;
+ALTER TABLE Logs ADD COLUMN record_id uuid;
+ALTER TABLE Logs ADD COLUMN document_id uuid;
+ALTER TABLE Logs ADD COLUMN file_path text;
