@@ -15,7 +15,7 @@ public class MeetingMembersTests : IClassFixture<SchemaDatabase>
     {
         _db = db;
         var nonVotingKind = Guid.NewGuid();
-        _db.Insert("Commitment", ("commitment_id", nonVotingKind), ("name", "Неустойка"), ("non_voting", true));
+        _db.Insert("Commitment", ("commitment_id", nonVotingKind), ("commitment_name", "Неустойка"), ("non_voting", true));
         Guid Creditor(string name, string inn, short queue, short part, out Guid registry)
         {
             var contact = Guid.NewGuid();
@@ -28,7 +28,7 @@ public class MeetingMembersTests : IClassFixture<SchemaDatabase>
         {
             var id = Guid.NewGuid();
             _db.Insert("CreditorClaim", ("claim_id", id), ("root_id", id), ("registry_id", registry), ("claim_sum", sum), ("date_in", dateIn),
-                ("commitment_id", kind), ("claim_is_note_vote", noteVote));
+                ("commitment_id", kind), ("claim_is_note_vote", noteVote), ("include", true), ("is_archive", false), ("building_sum", 0m));
             return id;
         }
         void Paid(Guid claim, decimal sum) =>

@@ -33,7 +33,7 @@ public class CurrentClaimsTests : IClassFixture<SchemaDatabase>
             if (confirmed.HasValue)
             {
                 outcome = Guid.NewGuid();
-                _db.Insert("AccountTransaction", ("transaction_id", outcome.Value), ("manproc_id", _manproc), ("outcome_is_confirmed", confirmed.Value));
+                _db.Insert("AccountTransaction", ("transaction_id", outcome.Value), ("outcome_is_confirmed", confirmed.Value));
             }
             _db.Insert("CreditorClaimHistory", ("hist_id", Guid.NewGuid()), ("claim_id", claim), ("sum_paid", sum), ("date_paid", date), ("outcome_id", outcome));
         }

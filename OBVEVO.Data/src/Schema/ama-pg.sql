@@ -297,7 +297,9 @@ CREATE TABLE Assembly (
 );
 CREATE TABLE AssemblyRepresentative (
     address text,
+    creditor_contact_id uuid,
     custom_status text,
+    debtor_id uuid,
     document text,
     manproc_id uuid,
     name text,
@@ -384,7 +386,7 @@ CREATE TABLE CreditorRegistry (
     creditor_bank_name text,
     creditor_bank_requisites text,
     creditor_bank_schet text,
-    creditor_no text,
+    creditor_no integer,
     date_in timestamp,
     director text,
     is_moved boolean,
@@ -1104,7 +1106,7 @@ CREATE TABLE ItemList (
     fedresurs_class_json text,
     g_iscustom boolean,
     g_name text,
-    inventory_number text,
+    inventory_number integer,
     is_available boolean,
     is_sale_paid boolean,
     made_year integer,
@@ -1536,169 +1538,6 @@ CREATE TABLE ElrolorMessages (
     publish_date timestamp,
     message_type text,
     message_number text
-
--- ===== Creditors' claims registry (read by the GARTARO current-claims, meetings and property parts) =====
--- One registry entry per creditor and queue of a procedure; claims hang under it, payments under
--- the claims. queue: 1-3 register queues (part 1 secured, 2 unsecured), 4x/50 claims that do not
--- vote, 10/100 builders' claims, 11-15 current (post-petition) claims of queues 1-5.
-CREATE TABLE CreditorRegistry (
-    registry_id       uuid PRIMARY KEY,
-    contact_id        uuid REFERENCES Contact (contact_id),
-    manproc_id        uuid,
-    building_id       uuid,
-    creditor_no       integer,
-    number_line       integer,
-    queue             smallint,
-    part              smallint,
-    date_in           timestamp,
-    root_id           uuid,
-    author            uuid,
-    note              text,
-    save_changed_date timestamp
-);
-
--- Kinds of claims (commitment_id of a claim); non_voting kinds give no vote at meetings.
-CREATE TABLE Commitment (
-    commitment_id uuid PRIMARY KEY,
-    name          varchar(255),
-    non_voting    boolean NOT NULL DEFAULT false
-);
-
--- A claim; a changed claim is a new row (prev_id/next_id, root_id = the first row's claim_id).
-CREATE TABLE CreditorClaim (
-    claim_id              uuid PRIMARY KEY,
-    registry_id           uuid REFERENCES CreditorRegistry (registry_id),
-    date_in               timestamp,
-    include               boolean NOT NULL DEFAULT true,
-    claim_date            timestamp,
-    claim_no              integer,
-    claim_ref_id          uuid,
-    claim_sum             numeric(19,4) NOT NULL DEFAULT 0,
-    building_info         text,
-    building_sum          numeric(19,4) NOT NULL DEFAULT 0,
-    building_rest         numeric(19,4) NOT NULL DEFAULT 0,
-    building_premise_info text,
-    number_line           integer,
-    perc_rate             numeric(19,4),
-    perc_period           varchar(50),
-    commitment            text,
-    claim                 text,
-    note                  text,
-    reason                text,
-    exclude_date          timestamp,
-    exclude_reason        text,
-    author                uuid,
-    root_id               uuid,
-    prev_id               uuid,
-    next_id               uuid,
-    canvote               boolean NOT NULL DEFAULT true,
-    status                integer,
-    datetime_added        timestamp,
-    commitment_id         uuid REFERENCES Commitment (commitment_id),
-    claim_group_id        uuid,
-    is_archive            boolean NOT NULL DEFAULT false,
-    prev_group_id         uuid,
-    comment               text,
-    receipt_date          timestamp,
-    casebook_doc_id       uuid,
-    transaction_id        uuid,
-    man_proc_team_id      uuid,
-    claim_is_note_vote    boolean NOT NULL DEFAULT false,
-    save_changed_date     timestamp,
-    is_mortgaged_property boolean NOT NULL DEFAULT false
-);
-
--- Payments on a claim; outcome_id is the money transaction that paid it.
-CREATE TABLE CreditorClaimHistory (
-    hist_id      uuid PRIMARY KEY,
-    claim_id     uuid REFERENCES CreditorClaim (claim_id),
-    number_line  integer,
-    date_in      timestamp,
-    date_paid    timestamp,
-    comment      text,
-    sum_paid     numeric(19,4) NOT NULL DEFAULT 0,
-    link_to_next varchar(255),
-    outcome_id   uuid
-);
-
--- Money transactions of the procedure, as far as the claim payments read them.
-CREATE TABLE AccountTransaction (
-    transaction_id       uuid PRIMARY KEY,
-    manproc_id           uuid,
-    outcome_is_confirmed boolean NOT NULL DEFAULT false
-);
-
--- Creditors' representatives at meetings.
-CREATE TABLE AssemblyRepresentative (
-    repr_id             uuid PRIMARY KEY,
-    manproc_id          uuid,
-    debtor_id           uuid,
-    creditor_contact_id uuid,
-    name                text,
-    status              integer NOT NULL DEFAULT 0,
-    document            text
-);
-
--- ===== Estate: item groups and items (personal property of a debtor-citizen: is_personal rows) =====
-CREATE TABLE ItemGroup (
-    group_id                   uuid PRIMARY KEY,
-    name                       varchar(255),
-    iscustom                   boolean NOT NULL DEFAULT false,
-    group_type                 integer NOT NULL DEFAULT 0,
-    kind                       integer NOT NULL DEFAULT 0,
-    report_order_by            integer,
-    showall                    boolean NOT NULL DEFAULT false,
-    is_personal_property_group boolean NOT NULL DEFAULT false
-);
-
-CREATE TABLE ItemList (
-    item_id               uuid PRIMARY KEY,
-    manproc_id            uuid,
-    group_id              uuid REFERENCES ItemGroup (group_id),
-    item_number           integer,
-    name                  varchar(255),
-    inventory_number      varchar(50),
-    made_year             integer,
-    quantity              double precision,
-    price_balance         double precision,
-    price_permanent       double precision,
-    price_estimation      double precision,
-    price_sold            double precision,
-    price_manager         double precision,
-    item_exclude          boolean NOT NULL DEFAULT false,
-    reason_for_exclusion  text,
-    item_deposit          boolean NOT NULL DEFAULT false,
-    owned_by_mortgagee    boolean NOT NULL DEFAULT false,
-    item_sold             boolean NOT NULL DEFAULT false,
-    comment               text,
-    claim_id              uuid,
-    date_sold             timestamp,
-    sold_contract_number  varchar(255),
-    item_sum              double precision,
-    valuta                varchar(50),
-    bank                  uuid,
-    type6                 integer,
-    is_write_off          boolean NOT NULL DEFAULT false,
-    write_off_reason      text,
-    write_off_date        timestamp,
-    is_available          boolean NOT NULL DEFAULT true,
-    at_balance            boolean NOT NULL DEFAULT false,
-    author                uuid,
-    tag                   integer,
-    json                  text,
-    has_pinned_file       boolean NOT NULL DEFAULT false,
-    is_personal           boolean NOT NULL DEFAULT false,
-    report_string         text,
-    inventory_report      text,
-    method_implementation text,
-    is_sale_paid          boolean NOT NULL DEFAULT false
-);
-
--- Items pledged for claims.
-CREATE TABLE ItemListCreditorClaim (
-    item_id  uuid REFERENCES ItemList (item_id),
-    claim_id uuid REFERENCES CreditorClaim (claim_id),
-    PRIMARY KEY (item_id, claim_id)
 );
 -- ===== BO part A: managers, users, procedures =================================================
 -- When the user last switched to a procedure (ManagerProcedureBO.UpdateAMAProcedureSwitchDate;
