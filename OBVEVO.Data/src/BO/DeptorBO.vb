@@ -76,6 +76,15 @@ Namespace BO
             Return Not row.IscategoryNull() AndAlso row.category = BuilderCategory
         End Function
 
+        ''' <summary>True for a debtor who is a developer; False for none or an unknown one.</summary>
+        Public Shared Function IsBuilder(ByVal deptorId As Guid, Optional ByVal transaction As IDbTransaction = Nothing) As Boolean
+            If deptorId = Guid.Empty Then Return False
+            Dim ds As New DeptorDS()
+            Dim adapter As New DeptorTableAdapter() With {.Transaction = transaction}
+            adapter.FillById(ds.Deptor, deptorId)
+            Return ds.Deptor.Count > 0 AndAlso IsBuilder(ds.Deptor(0))
+        End Function
+
         ''' <summary>The debtor's name: a citizen's last, first and middle name, else the name.</summary>
         Public Shared Function GetDeptorName(ByVal deptorId As Guid, Optional ByVal connection As IDbConnection = Nothing, Optional ByVal transaction As IDbTransaction = Nothing) As String
             Dim ds As New DeptorDS()

@@ -610,7 +610,7 @@ Partial Public Class CreditorRegistryDS
                     ByVal creditor_bank_name As String,  _
                     ByVal creditor_bank_requisites As String,  _
                     ByVal creditor_bank_schet As String,  _
-                    ByVal creditor_no As String,  _
+                    ByVal creditor_no As Long,  _
                     ByVal date_in As Date,  _
                     ByVal director As String,  _
                     ByVal is_moved As Boolean,  _
@@ -724,7 +724,7 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.columncreditor_bank_requisites)
             Me.columncreditor_bank_schet = New System.Data.DataColumn("creditor_bank_schet", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncreditor_bank_schet)
-            Me.columncreditor_no = New System.Data.DataColumn("creditor_no", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columncreditor_no = New System.Data.DataColumn("creditor_no", GetType(Long), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncreditor_no)
             Me.columndate_in = New System.Data.DataColumn("date_in", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndate_in)
@@ -1082,10 +1082,10 @@ Partial Public Class CreditorRegistryDS
             End Set
         End Property
         
-        Public Property creditor_no() As String
+        Public Property creditor_no() As Long
             Get
                 Try 
-                    Return CType(Me(Me.tableCreditorRegistry.creditor_noColumn),String)
+                    Return CType(Me(Me.tableCreditorRegistry.creditor_noColumn),Long)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -1,0 +1,164 @@
+Imports System.IO
+Imports Npgsql
+Imports OBVEVO.Data
+Imports OBVEVO.Data.BO
+
+''' <summary>
+''' The creditors' registry and the debtor's lists through the BOs of part B, against a database made
+''' from Schema/ama-pg.sql (one per test, dropped afterwards).
+''' </summary>
+Public Class PartBTests
+    Implements IDisposable
+
+    Private ReadOnly _database As String = "ama_test_" & Guid.NewGuid().ToString("N")
+    Private ReadOnly _manProcId As Guid = Guid.NewGuid()
+    Private ReadOnly _deptorId As Guid = Guid.NewGuid()
+
+    Private Shared Function ConnectionString(database As String) As String
+        Dim env = Function(name As String, value As String) If(String.IsNullOrEmpty(Environment.GetEnvironmentVariable(name)), value, Environment.GetEnvironmentVariable(name))
+        Return New NpgsqlConnectionStringBuilder() With {.Host = env("AMA_TEST_PGHOST", "localhost"), .Port = Integer.Parse(env("AMA_TEST_PGPORT", "5432")),
+            .Username = env("AMA_TEST_PGUSER", "postgres"), .Password = env("AMA_TEST_PGPASSWORD", "postgres"), .Database = database, .Pooling = False}.ToString()
+    End Function
+
+    Public Sub New()
+        Using server As New NpgsqlConnection(ConnectionString("postgres"))
+            server.Open()
+            Using command As New NpgsqlCommand("CREATE DATABASE " & _database, server)
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+        DB.g_Connection = New NpgsqlConnection(ConnectionString(_database))
+        DB.g_Connection.Open()
+        Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")))
+        Execute(String.Format("INSERT INTO Deptor (deptor_id, name, category) VALUES ('{0}', 'ООО ""Ромашка""', 'Юридическое лицо'); " &
+            "INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, closed) VALUES ('{1}', '{2}', '{3}', '{0}', false)",
+            _deptorId, _manProcId, Guid.NewGuid(), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)))
+    End Sub
+
+    Private Sub Execute(sql As String)
+        Using command = DB.g_Connection.CreateCommand()
+            command.CommandText = sql
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    ''' <summary>A creditor entry in a queue and part with one claim, saved together as the registry import does.</summary>
+    Private Function AddClaim(name As String, queue As Byte, part As Byte, sum As Decimal, dateIn As Date, Optional groupId As Guid = Nothing) As CreditorRegistryDS.CreditorClaimRow
+        Dim ds As New CreditorRegistryDS()
+        Dim entry = CreditorRegistryBO.NewCreditorRegistryRow(ds)
+        entry.manproc_id = _manProcId
+        entry.queue = queue
+        entry.part = part
+        entry.name = name
+        entry.creditor_no = CreditorRegistryBO.GetNextCreditorNumber(_manProcId)
+        entry.number_line = CreditorRegistryBO.GetNextNumberLine(_manProcId, queue, part)
+        ds.CreditorRegistry.AddCreditorRegistryRow(entry)
+        Dim claim = CreditorClaimBO.NewCreditorClaimRow(ds)
+        claim.registry_id = entry.registry_id
+        claim.claim_sum = sum
+        claim.include = True
+        claim.date_in = dateIn
+        If groupId <> Guid.Empty Then claim.claim_group_id = groupId
+        ds.CreditorClaim.AddCreditorClaimRow(claim)
+        CreditorClaimBO.Create(ds, "")
+        Return CreditorClaimBO.GetById(claim.claim_id)
+    End Function
+
+    Private Sub AddRepayment(claimId As Guid, sum As Decimal, paid As Date)
+        Dim ds As New CreditorRegistryDS()
+        Dim history = CreditorClaimHistoryBO.NewCreditorClaimHistoryRow(ds)
+        history.claim_id = claimId
+        history.sum_paid = sum
+        history.date_paid = paid
+        history.date_in = paid
+        ds.CreditorClaimHistory.AddCreditorClaimHistoryRow(history)
+        CreditorClaimHistoryBO.Create(ds)
+    End Sub
+
+    <Fact>
+    Public Sub QueueTableTotalsTheClaimsInTheRegistryAtTheDateWithWhatWasRepaid()
+        Dim day = New Date(2024, 3, 1)
+        Dim bank = AddClaim("Банк", 3, 1, 1000D, day)
+        AddClaim("Поставщик", 3, 2, 3000D, day)
+        Dim group = Guid.NewGuid()
+        AddClaim("Сокредитор 1", 3, 2, 500D, day, group)
+        AddClaim("Сокредитор 2", 3, 2, 500D, day, group)
+        AddClaim("Поздний", 3, 2, 9000D, day.AddMonths(2))
+        Dim worker = AddClaim("Работник", 2, 1, 200D, day)
+        Execute(String.Format("UPDATE CreditorClaim SET status = 1 WHERE claim_id = '{0}'", worker.claim_id))
+        AddRepayment(worker.claim_id, 50D, day.AddDays(5))
+        AddRepayment(bank.claim_id, 250D, day.AddDays(10))
+
+        Dim args As New RegistryTotalsArgs(_manProcId, Nothing)
+        Dim table = RegistryFacade.GetQueueTable(args, day.AddMonths(1), False, _deptorId)
+
+        Dim third = table.Single(Function(q) q.Number = 3 AndAlso q.Include = 0)
+        Assert.Equal(4500.0, third.Sum)
+        Assert.Equal(250.0, third.Cancel)
+        Assert.Equal(5.56, third.Percent)
+        Assert.Equal({1000.0, 3500.0, 0.0, 0.0}, third.Parts.Select(Function(p) p.Sum))
+        Assert.Equal(25.0, table.Single(Function(q) q.Number = 3 AndAlso q.Include = 1).Percent)
+        ' A claim ended for what was repaid counts with the repaid sum, in full.
+        Dim second = table.Single(Function(q) q.Number = 2)
+        Assert.Equal(50.0, second.Sum)
+        Assert.Equal(100.0, second.Claims.Single().Percent)
+        Dim subtotal = table.Single(Function(q) q.Name = "Итого:")
+        Assert.Equal(4550.0, subtotal.Sum)
+        Assert.Equal(300.0, subtotal.Cancel)
+        Dim calculator As New RegistryTotalsCalculator(args)
+        Assert.Equal(2, calculator.CountInClaims(3, 2, day.AddMonths(1)))
+        Assert.Equal(3, calculator.CountCreditors(3, 2, day.AddMonths(1)))
+    End Sub
+
+    <Fact>
+    Public Sub ExcludedClaimLeavesTheTotalsAndARepaymentEditKeepsOneCurrentVersion()
+        Dim day = New Date(2024, 3, 1)
+        Dim claim = AddClaim("Банк", 3, 2, 1000D, day)
+        AddRepayment(claim.claim_id, 100D, day.AddDays(1))
+        Dim ds As New CreditorRegistryDS()
+        CreditorClaimHistoryBO.GetListByClaimID(claim.claim_id, Date.MaxValue, ds)
+        Dim original As New CreditorRegistryDS()
+        CreditorClaimHistoryBO.GetListByClaimID(claim.claim_id, Date.MaxValue, original)
+        Dim history = ds.CreditorClaimHistory.Single()
+        history.sum_paid = 400D
+        CreditorClaimHistoryBO.Update(history, original.CreditorClaimHistory.Single(), True, ds)
+
+        Assert.Equal(400D, CreditorClaimHistoryBO.GetSumPaid(claim.claim_id, Date.MaxValue, claim.root_id, True))
+        Dim all As New CreditorRegistryDS()
+        CreditorClaimHistoryBO.GetListByClaimID(claim.claim_id, Date.MaxValue, all)
+        Assert.Equal(2, all.CreditorClaimHistory.Count)
+        Assert.Equal(600D, RegistryTotalsCalculator.GetRestSumByHistoryId(all.CreditorClaimHistory, {claim}, day.AddDays(1), day.AddDays(1), history.hist_id))
+
+        Execute(String.Format("UPDATE CreditorClaim SET exclude_date = '2024-04-01' WHERE claim_id = '{0}'", claim.claim_id))
+        Dim calculator As New RegistryTotalsCalculator(New RegistryTotalsArgs(_manProcId, Nothing))
+        Assert.Equal(1000D, calculator.TotalSumClaim(3, 2, New Date(2024, 3, 15)))
+        Assert.Equal(0D, calculator.TotalSumClaim(3, 2, New Date(2024, 4, 15)))
+        Assert.Equal(1, calculator.CountExClaims(3, 2, New Date(2024, 4, 15)))
+    End Sub
+
+    <Fact>
+    Public Sub PledgeShareIsThePledgedSumOverTheClaim()
+        Dim claim = AddClaim("Банк", 3, 1, 2000D, New Date(2024, 3, 1))
+        Dim ds As New CreditorRegistryDS()
+        Dim pawn = CreditorClaimPawnBO.NewCreditorClaimPawnRow(ds)
+        pawn.claim_id = claim.claim_id
+        pawn.pawn_sum = 500D
+        pawn.number_line = CInt(CreditorClaimPawnBO.GetNextNumberLine(claim.claim_id))
+        ds.CreditorClaimPawn.AddCreditorClaimPawnRow(pawn)
+        CreditorClaimPawnBO.Create(ds)
+
+        Dim pawns = RegistryFacade.GetCreditorClaimPawnListByQueue(New RegistryTotalsArgs(_manProcId, Nothing), New Date(2024, 5, 1), 3)
+        Assert.Equal(0.25D, pawns.Single()._percent)
+        Assert.Equal(2L, CreditorClaimPawnBO.GetNextNumberLine(claim.claim_id))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DB.CloseDatabaseConnection()
+        Using server As New NpgsqlConnection(ConnectionString("postgres"))
+            server.Open()
+            Using command As New NpgsqlCommand("DROP DATABASE IF EXISTS " & _database, server)
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+End Class
