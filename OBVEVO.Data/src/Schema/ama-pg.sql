@@ -1571,3 +1571,6 @@ ALTER TABLE Logs ADD COLUMN table_name text;
 ALTER TABLE Logs ADD COLUMN record_id uuid;
 ALTER TABLE Logs ADD COLUMN document_id uuid;
 ALTER TABLE Logs ADD COLUMN file_path text;
+-- ===== BO part B: creditors' registry, contacts, debtors and their lists =====
+-- A debtor whose case is closed (DeptorBO.Close, DeptorBO.GetOpened).
+ALTER TABLE Deptor ADD COLUMN closed boolean NOT NULL DEFAULT false;

@@ -32,6 +32,11 @@ Namespace ContactDSTableAdapters
             Return FillWhere(table, "C.inn = @p0 AND C.contact_id <> @p1", inn, exceptId)
         End Function
 
+        ''' <summary>The contacts the condition (with its values as @p0, @p1 …) finds.</summary>
+        Friend Function FillBy(ByVal table As ContactDS.ContactDataTable, ByVal condition As String, ByVal ParamArray values As Object()) As Integer
+            Return FillWhere(table, condition, values)
+        End Function
+
         Protected Overrides Sub OnFilled(ByVal table As DataTable)
             For Each row As ContactDS.ContactRow In table.Rows
                 If row.RowState <> DataRowState.Unchanged OrElse Not row.IsContactFullNameNull() Then Continue For

@@ -18,6 +18,11 @@ Namespace DeptorDSTableAdapters
             Return FillWhere(table, "D.deptor_id = @p0", deptorId)
         End Function
 
+        ''' <summary>The debtors the condition (with its values as @p0, @p1 …) finds.</summary>
+        Friend Function FillBy(ByVal table As DeptorDS.DeptorDataTable, ByVal condition As String, ByVal ParamArray values As Object()) As Integer
+            Return FillWhere(table, condition, values)
+        End Function
+
         Public Function FillByManProcId(ByVal table As DeptorDS.DeptorDataTable, ByVal manProcId As Guid) As Integer
             Return FillWhere(table, "D.deptor_id IN (SELECT MP.deptor_id FROM ManagerProcedure AS MP WHERE MP.manproc_id = @p0)", manProcId)
         End Function
