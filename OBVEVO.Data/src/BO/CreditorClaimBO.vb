@@ -113,11 +113,6 @@ Namespace BO
             Return FillIn(Nothing, transaction, "CC.transaction_id = @p0", transactionId)
         End Function
 
-        ''' <summary>The claims of a building (participants of the construction) included into the registry by the date.</summary>
-        Public Shared Sub GetByBuildingIncluded(ByVal buildingId As Guid, ByVal [date] As Date, ByVal ds As CreditorRegistryDS, Optional ByVal transaction As IDbTransaction = Nothing)
-            FillIn(ds, transaction, "(CC.building_id = @p0 OR CR.building_id = @p1) AND CC.include = @p2 AND CC.date_in <= @p3", buildingId, buildingId, True, [date])
-        End Sub
-
         ''' <summary>All claims of a building.</summary>
         Public Shared Sub GetByBuilding(ByVal buildingId As Guid, ByVal ds As CreditorRegistryDS, Optional ByVal transaction As IDbTransaction = Nothing)
             FillIn(ds, transaction, "(CC.building_id = @p0 OR CR.building_id = @p1)", buildingId, buildingId)

@@ -756,7 +756,7 @@ CREATE TABLE DeptorsDebt (
     analyse_revision text,
     analyse_url text,
     author uuid,
-    bidding_stage_id uuid,
+    bidding_stage_id smallint,
     comment text,
     date_sold timestamp,
     debitor_contact_id uuid,
@@ -771,7 +771,7 @@ CREATE TABLE DeptorsDebt (
     debt_pretenzion text,
     debt_sale text,
     DebtDate timestamp,
-    DebtNumber text,
+    DebtNumber integer,
     debtor_bankruptcy text,
     DebtStatus double precision,
     DebtValue numeric,
@@ -781,7 +781,7 @@ CREATE TABLE DeptorsDebt (
     fedresurs_class_json text,
     has_pinned_file boolean,
     has_request boolean,
-    in_report text,
+    in_report boolean,
     inn text,
     is_sale_paid boolean,
     IsExact boolean,
@@ -794,8 +794,8 @@ CREATE TABLE DeptorsDebt (
     price_sold numeric,
     reason_for_exclusion text,
     recepient_pro_json text,
-    recepients_to_all text,
-    recepients_to_pro text,
+    recepients_to_all boolean,
+    recepients_to_pro boolean,
     region_code text,
     sold_contract_number text,
     sum_debited numeric,
@@ -1602,3 +1602,7 @@ ALTER TABLE Logs ADD COLUMN file_path text;
 -- ===== BO part B: creditors' registry, contacts, debtors and their lists =====
 -- A debtor whose case is closed (DeptorBO.Close, DeptorBO.GetOpened).
 ALTER TABLE Deptor ADD COLUMN closed boolean NOT NULL DEFAULT false;
+-- A debtor's debt shown on the data mart for the bidding (DeptorDebtsBO.UpdateAtDMForBiddingByItemId).
+ALTER TABLE DeptorsDebt ADD COLUMN at_dm_for_bidding boolean NOT NULL DEFAULT false;
+-- The key of a debtor's property row (DeptorsPropertyBO.GetByID/Delete).
+ALTER TABLE DeptorsProperty ADD COLUMN ID uuid PRIMARY KEY;

@@ -152,6 +152,74 @@ Public Class PartBTests
         Assert.Equal(2L, CreditorClaimPawnBO.GetNextNumberLine(claim.claim_id))
     End Sub
 
+    <Fact>
+    Public Sub DebtorAccountsComeWithTheirBankAndTheMainOneIsFound()
+        Dim bankId = Guid.NewGuid()
+        Execute(String.Format("INSERT INTO Contact (contact_id, lastname, shortname, inn, bank_bik) VALUES ('{0}', 'Публичное акционерное общество Банк', 'ПАО Банк', '7707083893', '044525225')", bankId))
+        Dim ds As New DeptorAccountDS()
+        For Each item In {New With {.Number = "40702810000000000001", .Type = 1L}, New With {.Number = "40702810000000000002", .Type = 3L}}
+            Dim row = DeptorAccountBO.NewDeptorAccountRow(ds)
+            row.deptor_id = _deptorId
+            row.account_contact_id = bankId
+            row.account = item.Number
+            row.account_type = CInt(item.Type)
+            row.open_date = New Date(2024, 1, 10)
+            ds.DeptorAccount.AddDeptorAccountRow(row)
+        Next
+        DeptorAccountBO.Create(ds)
+
+        Dim accounts = DeptorAccountBO.GetByManprocId(_manProcId).DeptorAccount
+        Assert.Equal(2, accounts.Count)
+        Assert.All(accounts, Sub(a) Assert.Equal("ПАО Банк", a.bank_fullname))
+        Assert.Equal("40702810000000000002", DeptorAccountBO.GetByDeptorIdAndAccountType(_deptorId, 3).DeptorAccount.Single().account)
+        Assert.True(DeptorAccountBO.HasMainDeptorAccount(_manProcId))
+        ' A statement can be booked only to an account whose kind has an accounting group in the procedure.
+        Assert.Empty(DeptorAccountBO.GetNotClosedWithAppointByAccountGroupAndManprocId(_manProcId).DeptorAccount)
+        Execute(String.Format("INSERT INTO Account (account_id, manproc_id, account_group, account_name) VALUES ('{0}', '{1}', 1, 'Основной')", Guid.NewGuid(), _manProcId))
+        Assert.Equal("40702810000000000001", DeptorAccountBO.GetNotClosedWithAppointByAccountGroupAndManprocId(_manProcId).DeptorAccount.Single().account)
+
+        Dim info = DeptorAccountBO.GetDebtorAccountsInfo(_deptorId).Cast(Of GARTARO.Domain.Debtor.BankAccount.DebtorBankAccount)().First()
+        Assert.Equal("044525225", info.Bik)
+        Assert.Equal("Открыт", info.BankAccountStatus)
+    End Sub
+
+    <Fact>
+    Public Sub DebtorDebtsAreNumberedListedAndRepaidByIncome()
+        Dim ds As New DeptorsDebtDS()
+        For Each item In {New With {.Name = "ООО Альфа", .Sum = 1000.0, .Excluded = False}, New With {.Name = "ООО Бета", .Sum = 500.0, .Excluded = True}}
+            Dim row = DeptorDebtsBO.NewDeptorsDebtRow(ds)
+            row.manproc_id = _manProcId
+            row.DebitorName = item.Name
+            row.Summ = item.Sum
+            row.item_exclude = item.Excluded
+            row.in_report = Not item.Excluded
+            row.DebtNumber = DeptorDebtsBO.GetLastNumber(_manProcId) + 1
+            ds.DeptorsDebt.AddDeptorsDebtRow(row)
+            DeptorDebtsBO.Create(ds)
+        Next
+
+        Assert.Equal(2L, DeptorDebtsBO.GetLastNumber(_manProcId))
+        Assert.Equal(2, DeptorDebtsBO.GetByManProcId(_manProcId).DeptorsDebt.Count)
+        Dim alfa = DeptorDebtsBO.GetDeptors(_manProcId).DeptorsDebt.Single()
+        Assert.Equal("ООО Альфа", alfa.DebitorName)
+        Assert.Equal(alfa.ID, DeptorDebtsBO.GetFiltered(_manProcId, "in_report").DeptorsDebt.Single().ID)
+
+        Dim income As New AccountDS()
+        Dim transaction = income.AccountTransaction.NewAccountTransactionRow()
+        transaction.debtor_debt_id = alfa.ID
+        DeptorDebtsBO.UpdateDebtorDebtByAccountTransactionRow(transaction, 300D)
+        DeptorDebtsBO.UpdateDebtorDebtByAccountTransactionRow(transaction, 200D)
+        Dim repaid = DeptorDebtsBO.GetByID(alfa.ID).DeptorsDebt.Single()
+        Assert.Equal(500.0, repaid.sum_repaid_debtor)
+        Assert.Equal(500.0, DeptorDebtsBO.GetCurrentSumm(repaid))
+
+        DeptorDebtsBO.UpdateAtDMForBiddingByItemId({alfa.ID}, True)
+        Dim shown = DeptorDebtsBO.GetDMItemsForBiddingIdsAndStatus(_manProcId)
+        Assert.True(shown(alfa.ID))
+        Assert.Equal(2, shown.Count)
+        Assert.Equal(alfa.ID, DeptorDebtsBO.GetDatamartItemsForBidding(_manProcId).ItemsForBidding.Single().item_id)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         DB.CloseDatabaseConnection()
         Using server As New NpgsqlConnection(ConnectionString("postgres"))

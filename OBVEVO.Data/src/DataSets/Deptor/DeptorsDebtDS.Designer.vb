@@ -675,7 +675,7 @@ Partial Public Class DeptorsDebtDS
                     ByVal analyse_revision As String,  _
                     ByVal analyse_url As String,  _
                     ByVal author As System.Guid,  _
-                    ByVal bidding_stage_id As System.Guid,  _
+                    ByVal bidding_stage_id As Short,  _
                     ByVal comment As String,  _
                     ByVal date_sold As Date,  _
                     ByVal debitor_contact_id As System.Guid,  _
@@ -690,7 +690,7 @@ Partial Public Class DeptorsDebtDS
                     ByVal debt_pretenzion As String,  _
                     ByVal debt_sale As String,  _
                     ByVal DebtDate As Date,  _
-                    ByVal DebtNumber As String,  _
+                    ByVal DebtNumber As Long,  _
                     ByVal debtor_bankruptcy As String,  _
                     ByVal DebtStatus As Double,  _
                     ByVal DebtValue As Decimal,  _
@@ -700,7 +700,7 @@ Partial Public Class DeptorsDebtDS
                     ByVal fedresurs_class_json As String,  _
                     ByVal has_pinned_file As Boolean,  _
                     ByVal has_request As Boolean,  _
-                    ByVal in_report As String,  _
+                    ByVal in_report As Boolean,  _
                     ByVal inn As String,  _
                     ByVal is_sale_paid As Boolean,  _
                     ByVal IsExact As Boolean,  _
@@ -713,8 +713,8 @@ Partial Public Class DeptorsDebtDS
                     ByVal price_sold As Decimal,  _
                     ByVal reason_for_exclusion As String,  _
                     ByVal recepient_pro_json As String,  _
-                    ByVal recepients_to_all As String,  _
-                    ByVal recepients_to_pro As String,  _
+                    ByVal recepients_to_all As Boolean,  _
+                    ByVal recepients_to_pro As Boolean,  _
                     ByVal region_code As String,  _
                     ByVal sold_contract_number As String,  _
                     ByVal sum_debited As Decimal,  _
@@ -818,7 +818,7 @@ Partial Public Class DeptorsDebtDS
             Me.Columns.Add(Me.columnanalyse_url)
             Me.columnauthor = New System.Data.DataColumn("author", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnauthor)
-            Me.columnbidding_stage_id = New System.Data.DataColumn("bidding_stage_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.columnbidding_stage_id = New System.Data.DataColumn("bidding_stage_id", GetType(Short), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnbidding_stage_id)
             Me.columncomment = New System.Data.DataColumn("comment", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncomment)
@@ -848,7 +848,7 @@ Partial Public Class DeptorsDebtDS
             Me.Columns.Add(Me.columndebt_sale)
             Me.columnDebtDate = New System.Data.DataColumn("DebtDate", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnDebtDate)
-            Me.columnDebtNumber = New System.Data.DataColumn("DebtNumber", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnDebtNumber = New System.Data.DataColumn("DebtNumber", GetType(Long), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnDebtNumber)
             Me.columndebtor_bankruptcy = New System.Data.DataColumn("debtor_bankruptcy", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndebtor_bankruptcy)
@@ -868,7 +868,7 @@ Partial Public Class DeptorsDebtDS
             Me.Columns.Add(Me.columnhas_pinned_file)
             Me.columnhas_request = New System.Data.DataColumn("has_request", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnhas_request)
-            Me.columnin_report = New System.Data.DataColumn("in_report", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnin_report = New System.Data.DataColumn("in_report", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnin_report)
             Me.columninn = New System.Data.DataColumn("inn", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columninn)
@@ -894,9 +894,9 @@ Partial Public Class DeptorsDebtDS
             Me.Columns.Add(Me.columnreason_for_exclusion)
             Me.columnrecepient_pro_json = New System.Data.DataColumn("recepient_pro_json", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepient_pro_json)
-            Me.columnrecepients_to_all = New System.Data.DataColumn("recepients_to_all", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnrecepients_to_all = New System.Data.DataColumn("recepients_to_all", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepients_to_all)
-            Me.columnrecepients_to_pro = New System.Data.DataColumn("recepients_to_pro", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnrecepients_to_pro = New System.Data.DataColumn("recepients_to_pro", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepients_to_pro)
             Me.columnregion_code = New System.Data.DataColumn("region_code", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnregion_code)
@@ -1075,10 +1075,10 @@ Partial Public Class DeptorsDebtDS
             End Set
         End Property
         
-        Public Property bidding_stage_id() As System.Guid
+        Public Property bidding_stage_id() As Short
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsDebt.bidding_stage_idColumn),System.Guid)
+                    Return CType(Me(Me.tableDeptorsDebt.bidding_stage_idColumn),Short)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1270,10 +1270,10 @@ Partial Public Class DeptorsDebtDS
             End Set
         End Property
         
-        Public Property DebtNumber() As String
+        Public Property DebtNumber() As Long
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsDebt.DebtNumberColumn),String)
+                    Return CType(Me(Me.tableDeptorsDebt.DebtNumberColumn),Long)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1400,10 +1400,10 @@ Partial Public Class DeptorsDebtDS
             End Set
         End Property
         
-        Public Property in_report() As String
+        Public Property in_report() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsDebt.in_reportColumn),String)
+                    Return CType(Me(Me.tableDeptorsDebt.in_reportColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1569,10 +1569,10 @@ Partial Public Class DeptorsDebtDS
             End Set
         End Property
         
-        Public Property recepients_to_all() As String
+        Public Property recepients_to_all() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsDebt.recepients_to_allColumn),String)
+                    Return CType(Me(Me.tableDeptorsDebt.recepients_to_allColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1582,10 +1582,10 @@ Partial Public Class DeptorsDebtDS
             End Set
         End Property
         
-        Public Property recepients_to_pro() As String
+        Public Property recepients_to_pro() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsDebt.recepients_to_proColumn),String)
+                    Return CType(Me(Me.tableDeptorsDebt.recepients_to_proColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

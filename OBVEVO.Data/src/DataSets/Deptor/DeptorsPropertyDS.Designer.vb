@@ -165,6 +165,7 @@ Partial Public Class DeptorsPropertyDS
     Partial Public Class DeptorsPropertyDataTable
         Inherits System.Data.TypedTableBase(Of DeptorsPropertyRow)
         
+        Private columnID As System.Data.DataColumn
         Private columnmanproc_id As System.Data.DataColumn
         
         Private columnPropName As System.Data.DataColumn
@@ -216,6 +217,12 @@ Partial Public Class DeptorsPropertyDS
             End Get
         End Property
         
+        Public ReadOnly Property IDColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnID
+            End Get
+        End Property
+
         Public ReadOnly Property manproc_idColumn() As System.Data.DataColumn
             Get
                 Return Me.columnmanproc_id
@@ -299,6 +306,7 @@ Partial Public Class DeptorsPropertyDS
         End Function
         
         Friend Sub InitVars()
+            Me.columnID = Me.Columns("ID")
             Me.columnmanproc_id = Me.Columns("manproc_id")
             Me.columnPropName = Me.Columns("PropName")
             Me.columnPropNote = Me.Columns("PropNote")
@@ -310,6 +318,8 @@ Partial Public Class DeptorsPropertyDS
         End Sub
         
         Private Sub InitClass()
+            Me.columnID = New System.Data.DataColumn("ID", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnID)
             Me.columnmanproc_id = New System.Data.DataColumn("manproc_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnmanproc_id)
             Me.columnPropName = New System.Data.DataColumn("PropName", GetType(String), Nothing, System.Data.MappingType.Element)
@@ -382,6 +392,27 @@ Partial Public Class DeptorsPropertyDS
         Friend Sub New(ByVal rb As System.Data.DataRowBuilder)
             MyBase.New(rb)
             Me.tableDeptorsProperty = CType(Me.Table,DeptorsPropertyDataTable)
+        End Sub
+
+        Public Property ID() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableDeptorsProperty.IDColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableDeptorsProperty.IDColumn) = value
+            End Set
+        End Property
+        
+        Public Function IsIDNull() As Boolean
+            Return Me.IsNull(Me.tableDeptorsProperty.IDColumn)
+        End Function
+        
+        Public Sub SetIDNull()
+            Me(Me.tableDeptorsProperty.IDColumn) = System.Convert.DBNull
         End Sub
         
         Public Property manproc_id() As System.Guid

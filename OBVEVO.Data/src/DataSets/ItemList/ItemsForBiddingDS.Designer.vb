@@ -1055,6 +1055,8 @@ Partial Public Class ItemsForBiddingDS
         
         Private columnrecepients_to_pro As System.Data.DataColumn
         
+        Private columnID As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "DebtorsDebtRecepients"
@@ -1108,6 +1110,12 @@ Partial Public Class ItemsForBiddingDS
             End Get
         End Property
         
+        Public ReadOnly Property IDColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnID
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As DebtorsDebtRecepientsRow
             Get
                 Return CType(Me.Rows(index),DebtorsDebtRecepientsRow)
@@ -1126,7 +1134,7 @@ Partial Public Class ItemsForBiddingDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddDebtorsDebtRecepientsRow(ByVal recepient_pro_json As String, ByVal recepients_to_all As String, ByVal recepients_to_pro As String) As DebtorsDebtRecepientsRow
+        Public Overloads Function AddDebtorsDebtRecepientsRow(ByVal recepient_pro_json As String, ByVal recepients_to_all As Boolean, ByVal recepients_to_pro As Boolean) As DebtorsDebtRecepientsRow
             Dim rowDebtorsDebtRecepientsRow As DebtorsDebtRecepientsRow = CType(Me.NewRow,DebtorsDebtRecepientsRow)
             rowDebtorsDebtRecepientsRow.ItemArray = New Object() {recepient_pro_json, recepients_to_all, recepients_to_pro}
             Me.Rows.Add(rowDebtorsDebtRecepientsRow)
@@ -1146,15 +1154,18 @@ Partial Public Class ItemsForBiddingDS
             Me.columnrecepient_pro_json = Me.Columns("recepient_pro_json")
             Me.columnrecepients_to_all = Me.Columns("recepients_to_all")
             Me.columnrecepients_to_pro = Me.Columns("recepients_to_pro")
+            Me.columnID = Me.Columns("ID")
         End Sub
         
         Private Sub InitClass()
             Me.columnrecepient_pro_json = New System.Data.DataColumn("recepient_pro_json", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepient_pro_json)
-            Me.columnrecepients_to_all = New System.Data.DataColumn("recepients_to_all", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnrecepients_to_all = New System.Data.DataColumn("recepients_to_all", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepients_to_all)
-            Me.columnrecepients_to_pro = New System.Data.DataColumn("recepients_to_pro", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnrecepients_to_pro = New System.Data.DataColumn("recepients_to_pro", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepients_to_pro)
+            Me.columnID = New System.Data.DataColumn("ID", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnID)
         End Sub
         
         Public Function NewDebtorsDebtRecepientsRow() As DebtorsDebtRecepientsRow
@@ -1226,10 +1237,10 @@ Partial Public Class ItemsForBiddingDS
             End Set
         End Property
         
-        Public Property recepients_to_all() As String
+        Public Property recepients_to_all() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableDebtorsDebtRecepients.recepients_to_allColumn),String)
+                    Return CType(Me(Me.tableDebtorsDebtRecepients.recepients_to_allColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1239,10 +1250,10 @@ Partial Public Class ItemsForBiddingDS
             End Set
         End Property
         
-        Public Property recepients_to_pro() As String
+        Public Property recepients_to_pro() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableDebtorsDebtRecepients.recepients_to_proColumn),String)
+                    Return CType(Me(Me.tableDebtorsDebtRecepients.recepients_to_proColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1251,6 +1262,27 @@ Partial Public Class ItemsForBiddingDS
                 Me(Me.tableDebtorsDebtRecepients.recepients_to_proColumn) = value
             End Set
         End Property
+        
+        Public Property ID() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableDebtorsDebtRecepients.IDColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableDebtorsDebtRecepients.IDColumn) = value
+            End Set
+        End Property
+        
+        Public Function IsIDNull() As Boolean
+            Return Me.IsNull(Me.tableDebtorsDebtRecepients.IDColumn)
+        End Function
+        
+        Public Sub SetIDNull()
+            Me(Me.tableDebtorsDebtRecepients.IDColumn) = System.Convert.DBNull
+        End Sub
         
         Public Function Isrecepient_pro_jsonNull() As Boolean
             Return Me.IsNull(Me.tableDebtorsDebtRecepients.recepient_pro_jsonColumn)
