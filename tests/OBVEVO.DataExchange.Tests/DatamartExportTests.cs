@@ -58,8 +58,18 @@ public class DatamartExportTests : IDisposable
     [Fact]
     public void CurrentClaimsExportValidatesAndHoldsTheCreditorsClaims()
     {
-        byte[] xml = new CurrentClaimsInfoBuilder().CreateXml(_manProcId);
+        AssertCurrentClaims(new CurrentClaimsInfoBuilder().CreateXml(_manProcId));
+    }
 
+    /// <summary>The same export in the library's other version (OBVEVO.CaseBook, the one 140 runs).</summary>
+    [Fact]
+    public void CaseBookCurrentClaimsExportValidatesAndHoldsTheCreditorsClaims()
+    {
+        AssertCurrentClaims(new OBVEVO.CaseBook.Xml.CurrentClaimsInfoBuilder().CreateXml(_manProcId));
+    }
+
+    void AssertCurrentClaims(byte[] xml)
+    {
         var doc = XDocument.Load(new MemoryStream(xml));
         Assert.Equal(Ns + "Оперативно_рабочая_информация_о_текущих_требованиях", doc.Root.Name);
         Assert.Equal("ООО \"Должник\"", doc.Root.Element(Ns + "Должник").Element(Ns + "Наименование").Value);

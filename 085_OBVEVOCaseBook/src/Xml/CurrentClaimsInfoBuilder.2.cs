@@ -210,7 +210,7 @@ namespace OBVEVO.CaseBook.Xml
                 string address = !contactRow.Isa_addressNull() ? contactRow.a_address : String.Empty;
                 // The legal address is filled for organizations only; the postal address below is
                 // filled for both kinds of creditor.
-                creditorInfo.Адрес = Address(index, region, city, address, AddressForm.AddressLine);
+                creditorInfo.Адрес = Address(index, region, city, address, AddressForm.Short);
             }
             else
             {
@@ -228,7 +228,7 @@ namespace OBVEVO.CaseBook.Xml
             string region2 = !contactRow.Isregion2Null() ? contactRow.region2 : String.Empty;
             string city2 = !contactRow.Iscity2Null() ? contactRow.city2 : String.Empty;
             string address2 = !contactRow.Isa_address2Null() ? contactRow.a_address2 : String.Empty;
-            creditorInfo.Адрес_почтовых_уведомлений = Address(index2, region2, city2, address2, AddressForm.AddressLine);
+            creditorInfo.Адрес_почтовых_уведомлений = Address(index2, region2, city2, address2, AddressForm.Short);
 
             // The bank block is written when the bank name, correspondent account or account
             // number is set, or when unstructured requisites are present.
@@ -255,7 +255,7 @@ namespace OBVEVO.CaseBook.Xml
 	    {
 	        if (contactRow.IsinnNull() || string.IsNullOrEmpty(contactRow.inn))
 	        {
-	            if (contactRow.type_id == ContactType.Person.GetGuid())
+	            if (contactRow.type_id == GetGuid(ContactType.Person))
 	                return false;
 	            else
 	                return true;
@@ -264,9 +264,9 @@ namespace OBVEVO.CaseBook.Xml
 	        {
 	            if (contactRow.inn.Length == 12)
 	                return false;
-	            else if (contactRow.type_id == ContactType.Person.GetGuid() && contactRow.inn.Length == 10)
+	            else if (contactRow.type_id == GetGuid(ContactType.Person) && contactRow.inn.Length == 10)
 	                return true;
-	            else if (contactRow.type_id != ContactType.Person.GetGuid())
+	            else if (contactRow.type_id != GetGuid(ContactType.Person))
 	                return true;
 	            else //вообще-то теперь такого не должно быть..
 	            {
