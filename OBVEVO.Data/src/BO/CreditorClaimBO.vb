@@ -398,6 +398,30 @@ Namespace BO
             Return queue = 100
         End Function
 
+        ''' <summary>
+        ''' The date the version before the claim entered the registry, which the claim's own date
+        ''' may not precede: with createArchive (the stored claim becomes that version) the stored
+        ''' claim's date, else its previous (archived) version's; Date.MinValue without one.
+        ''' </summary>
+        Public Shared Function GetPrevDate(ByVal claim As CreditorClaimRow, ByVal createArchive As Boolean) As Date
+            Dim previousId As Object = Nothing
+            If createArchive Then
+                previousId = claim.claim_id
+            ElseIf Not claim.Isprev_idNull() Then
+                previousId = claim.prev_id
+            End If
+            If previousId Is Nothing Then Return Date.MinValue
+            Dim value As Object = New BOQuery().Value("SELECT date_in FROM CreditorClaim WHERE claim_id = @p0", previousId)
+            Return If(value Is Nothing, Date.MinValue, CDate(value))
+        End Function
+
+        ''' <summary>The date the claim's next version entered the registry, which the claim's own date may not pass; Date.MaxValue without one.</summary>
+        Public Shared Function GetNextDate(ByVal claim As CreditorClaimRow) As Date
+            If claim.Isnext_idNull() Then Return Date.MaxValue
+            Dim value As Object = New BOQuery().Value("SELECT date_in FROM CreditorClaim WHERE claim_id = @p0", claim.next_id)
+            Return If(value Is Nothing, Date.MaxValue, CDate(value))
+        End Function
+
 #End Region
 
 #Region "Sums"

@@ -194,6 +194,24 @@ Namespace BO
             Return ds.Contact
         End Function
 
+        ''' <summary>
+        ''' The contacts of the participants of the construction (the builder's registry, queue 100)
+        ''' with a claim in it at the date (included by then, not excluded by then).
+        ''' </summary>
+        Public Shared Function GetIncludedBuildingByDate(ByVal manProcId As Guid, ByVal [date] As Date) As ContactDS.ContactDataTable
+            Dim ds As New ContactDS()
+            Dim text As String = "SELECT C.*, CT.name AS ContactTypeName FROM Contact AS C LEFT JOIN ContactType AS CT ON CT.type_id = C.type_id WHERE C.contact_id IN (" &
+                "SELECT CR.contact_id FROM CreditorRegistry AS CR INNER JOIN CreditorClaim AS CC ON CC.registry_id = CR.registry_id " &
+                "WHERE CR.manproc_id = @p0 AND CR.queue = @p1 AND CC.include = @p2 AND CC.date_in <= @p3 AND (CC.exclude_date IS NULL OR CC.exclude_date > @p4) " &
+                "AND (CC.is_archive IS NULL OR CC.is_archive = @p5)) ORDER BY C.lastname"
+            Call New BOQuery().Fill(ds.Contact, text, manProcId, CByte(100), True, [date], [date], False)
+            For Each row As ContactDS.ContactRow In ds.Contact
+                row.ContactFullName = ContactBO.GetFullName(row)
+            Next
+            ds.Contact.AcceptChanges()
+            Return ds.Contact
+        End Function
+
         ''' <summary>The creditors of the registry (queues 1, 2, 3, 10) with a claim in it at the date.</summary>
         Public Shared Function GetIncludedCreditorCountByDate(ByVal manProcId As Guid, ByVal [date] As Date) As Long
             Dim text As String = "SELECT COUNT(DISTINCT CR.contact_id) FROM CreditorRegistry AS CR INNER JOIN CreditorClaim AS CC ON CC.registry_id = CR.registry_id " &

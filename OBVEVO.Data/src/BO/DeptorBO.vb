@@ -73,8 +73,10 @@ Namespace BO
         End Function
 
         ''' <summary>The debtors of a manager's procedures (all, or those with an open procedure).</summary>
-        Public Shared Function GetByManagerId(ByVal managerId As Guid, Optional ByVal showClosed As Boolean = True) As DeptorDS
-            Return Find(If(showClosed, OfManager, "D.deptor_id IN (SELECT MP.deptor_id FROM ManagerProcedure AS MP WHERE MP.manager_id = @p0 AND MP.closed = @p1)") & " ORDER BY D.name", managerId, False)
+        Public Shared Function GetByManagerId(ByVal managerId As Guid, Optional ByVal showClosed As Boolean = True, Optional ByVal connection As IDbConnection = Nothing, Optional ByVal transaction As IDbTransaction = Nothing) As DeptorDS
+            Dim result As New DeptorDS()
+            Adapter(transaction, connection).FillBy(result.Deptor, If(showClosed, OfManager, "D.deptor_id IN (SELECT MP.deptor_id FROM ManagerProcedure AS MP WHERE MP.manager_id = @p0 AND MP.closed = @p1)") & " ORDER BY D.name", managerId, False)
+            Return result
         End Function
 
         ''' <summary>

@@ -1606,3 +1606,5 @@ ALTER TABLE Deptor ADD COLUMN closed boolean NOT NULL DEFAULT false;
 ALTER TABLE DeptorsDebt ADD COLUMN at_dm_for_bidding boolean NOT NULL DEFAULT false;
 -- The key of a debtor's property row (DeptorsPropertyBO.GetByID/Delete).
 ALTER TABLE DeptorsProperty ADD COLUMN ID uuid PRIMARY KEY;
+-- A worker's SNILS (032's WorkerDAO writes it beside WorkerBO's rows).
+ALTER TABLE Worker ADD COLUMN snils text;

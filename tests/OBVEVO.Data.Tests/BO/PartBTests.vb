@@ -220,6 +220,47 @@ Public Class PartBTests
         Assert.Equal(alfa.ID, DeptorDebtsBO.GetDatamartItemsForBidding(_manProcId).ItemsForBidding.Single().item_id)
     End Sub
 
+    <Fact>
+    Public Sub AWorkerIsAPersonContactAndIsDismissedByTheOrderDate()
+        Dim ds As New WorkerDS()
+        Dim worker = WorkerBO.NewWorkerRow(ds)
+        worker.deptor_id = _deptorId
+        worker.lastname = "Петров"
+        worker.firstname = "Пётр"
+        worker.position = "Кладовщик"
+        ds.Worker.AddWorkerRow(worker)
+        WorkerBO.Create(ds)
+
+        Dim saved = WorkerBO.GetById(worker.worker_id).Worker.Single()
+        Assert.Equal("Петров", ContactBO.GetById(saved.contact_id).Contact.Single().lastname)
+        Assert.Equal("Петров Пётр", WorkerBO.GetWorkerName(worker.worker_id))
+        Assert.Empty(WorkerBO.GetFiredWorkerByDeptorId(_deptorId).Worker)
+
+        WorkerBO.DismissWorkersByDate({worker.worker_id}, New Date(2024, 6, 3))
+        Dim fired = WorkerBO.GetFiredWorkerByDeptorId(_deptorId).Worker.Single()
+        Assert.Equal(New Date(2024, 6, 3), fired.order_date)
+    End Sub
+
+    <Fact>
+    Public Sub ACasebookClaimBecomesADraftOfItsCreditorAndIsFoundAgain()
+        Dim docId = Guid.NewGuid()
+        Dim courtClaim As New GARTARO.Domain.CourtCreditorClaim With {.ManProcId = _manProcId, .CreditorName = "ООО ""Поставщик""", .CreditorINN = "7701234567",
+            .CreditorOGRN = "1027700000001", .CasebookDocId = docId, .QueueNumber = 3, .Part = 2, .ClaimSum = 1500D}
+        Dim contactId = CaseBookContactBO.CreateContactWithInnOgrn(courtClaim)
+        Dim registryId = CaseBookCreditorRegistryBO.CreateRegistryFromCasebookData(courtClaim, contactId)
+        Dim courtDoc As New GARTARO.Domain.CourtDocInfo With {.Name = "А40-1/2024", .PublishDate = New Date(2024, 2, 1)}
+        Dim claimId = CaseBookCreditorClaimBO.CreateClaim(courtClaim, registryId, courtDoc, "Определение")
+
+        Dim draft = CreditorClaimBO.GetById(claimId)
+        Assert.False(draft.include)
+        Assert.Equal("Определение от 01.02.2024 А40-1/2024", draft.reason)
+        Assert.Equal(claimId, CaseBookCreditorClaimBO.GetClaimByCasebookInfo(docId, registryId, contactId, _manProcId, 1500D).CreditorClaim.Single().claim_id)
+        Dim listed = CaseBookCreditorClaimBO.GetClaimsByManProcId(_manProcId).Single()
+        Assert.Equal("7701234567", listed.CreditorINN)
+        Assert.Equal(CByte(3), listed.QueueNumber)
+        Assert.Equal(docId, listed.CasebookDocId)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         DB.CloseDatabaseConnection()
         Using server As New NpgsqlConnection(ConnectionString("postgres"))
