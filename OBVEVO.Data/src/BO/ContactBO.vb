@@ -205,11 +205,7 @@ Namespace BO
         ''' debtor. Returns the data set it filled.
         ''' </summary>
         Public Shared Function GetByFilter(ByVal ds As ContactDS, ByVal procedureId As Guid, ByVal deptorId As Guid, ByVal filterWhere As String, ByVal filterParams As ArrayList, ByVal calculateNames As Boolean) As ContactDS
-            Dim condition As String = filterWhere
-            If Not String.IsNullOrWhiteSpace(condition) Then
-                condition = condition.Trim()
-                If condition.StartsWith("WHERE ", StringComparison.OrdinalIgnoreCase) Then condition = condition.Substring(6)
-            End If
+            Dim condition As String = BaseFilterParams.Condition(New BaseFilterParams(Nothing) With {.FilterWhere = If(filterWhere, String.Empty)}, "Contact", "C", "ContactType", "CT")
             Dim text As String = "SELECT C.*, CT.name AS ContactTypeName FROM Contact AS C LEFT JOIN ContactType AS CT ON CT.type_id = C.type_id" &
                 If(String.IsNullOrWhiteSpace(condition), "", " WHERE " & condition) & " ORDER BY C.lastname"
             BaseFilterParams.Fill(ds.Contact, text, filterParams, Nothing, Nothing)

@@ -154,7 +154,7 @@ Namespace BO
         End Sub
 
         Private Shared Sub FillFiltered(ByVal ds As CreditorRegistryDS, ByVal condition As String, ByVal filterParams As BaseFilterParams, ByVal ParamArray values As Object())
-            Dim filter As String = BaseFilterParams.Condition(filterParams)
+            Dim filter As String = BaseFilterParams.Condition(filterParams, "CreditorClaim", "CC", "CreditorRegistry", "CR", "Contact", "C")
             If filter = String.Empty Then
                 Fill(ds, condition & " ORDER BY CR.queue, CR.part, CC.number_line", values)
                 Return

@@ -117,7 +117,7 @@ Namespace BO
         End Sub
 
         Private Shared Sub FillFiltered(ByVal ds As CreditorRegistryDS, ByVal condition As String, ByVal filterParams As BaseFilterParams, ByVal transaction As IDbTransaction, ByVal ParamArray values As Object())
-            Dim filter As String = BaseFilterParams.Condition(filterParams)
+            Dim filter As String = BaseFilterParams.Condition(filterParams, "CreditorRegistry", "CR", "Contact", "C")
             If filter = String.Empty Then
                 Fill(ds, transaction, condition & " ORDER BY CR.queue, CR.part, CR.number_line", values)
             Else

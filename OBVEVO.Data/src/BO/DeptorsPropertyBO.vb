@@ -22,7 +22,7 @@ Namespace BO
 
         ''' <summary>The procedure's property rows that a user's filter (its condition with " WHERE " and its parameters) finds.</summary>
         Public Shared Function GetByFilter(ByVal manProcId As Guid, ByVal filterWhere As String, ByVal filterParams As ArrayList) As DeptorsPropertyDS
-            Dim condition As String = BaseFilterParams.Condition(New BaseFilterParams(Nothing) With {.FilterWhere = If(filterWhere, String.Empty)})
+            Dim condition As String = BaseFilterParams.Condition(New BaseFilterParams(Nothing) With {.FilterWhere = If(filterWhere, String.Empty)}, "DeptorsProperty", "DP")
             Dim result As New DeptorsPropertyDS()
             BaseFilterParams.Fill(result.DeptorsProperty, SelectText & " WHERE DP.manproc_id = @p0" & If(condition = "", "", " AND (" & condition & ")") & " ORDER BY DP.PropNumber",
                 filterParams, Nothing, Nothing, manProcId)

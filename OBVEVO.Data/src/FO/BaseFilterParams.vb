@@ -28,6 +28,18 @@ Public Class BaseFilterParams
     End Function
 
     ''' <summary>
+    ''' The condition alone, with the tables the filter names (FO.AMADataMap: "Table.column") put
+    ''' as the select that takes it names them (pairs of table and alias, e.g. "CreditorRegistry", "CR").
+    ''' </summary>
+    Friend Shared Function Condition(ByVal filter As BaseFilterParams, ByVal ParamArray tableAliases As String()) As String
+        Dim text As String = Condition(filter)
+        For i As Integer = 0 To tableAliases.Length - 2 Step 2
+            text = System.Text.RegularExpressions.Regex.Replace(text, "\b" & tableAliases(i) & "\.", tableAliases(i + 1) & ".")
+        Next
+        Return text
+    End Function
+
+    ''' <summary>
     ''' Adds the rows a select finds to the table: the values as @p0, @p1 … and a filter's parameters
     ''' by their own names, on the transaction's connection, the given one or DB.g_Connection.
     ''' </summary>

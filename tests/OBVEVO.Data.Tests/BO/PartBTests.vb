@@ -261,6 +261,28 @@ Public Class PartBTests
         Assert.Equal(docId, listed.CasebookDocId)
     End Sub
 
+
+    <Fact>
+    Public Sub RegistryFiltersNameTheQueueAndPartAndNarrowTheClaimsByTheCreditor()
+        Dim first = AddClaim("ООО Альфа", 3, 1, 1000D, New Date(2024, 3, 1))
+        Dim second = AddClaim("ООО Бета", 3, 1, 2000D, New Date(2024, 3, 1))
+        For Each item In {New With {.Claim = first, .Inn = "7700000001"}, New With {.Claim = second, .Inn = "7700000002"}}
+            Dim contactId = Guid.NewGuid()
+            Execute(String.Format("INSERT INTO Contact (contact_id, lastname, inn) VALUES ('{0}', 'Кредитор', '{1}'); UPDATE CreditorRegistry SET contact_id = '{0}' WHERE registry_id = '{2}'", contactId, item.Inn, item.Claim.registry_id))
+        Next
+
+        Dim thirdFirst = FO.RegistryClaimFO.Instance.PredefinedFilters.Cast(Of GARTARO.Filters.Core.NamedCustomDBFilter)().Single(Function(f) f.Name = "Третья очередь (часть 1)")
+        Dim queueParams As New BaseFilterParams(thirdFirst)
+        Assert.Contains("Registry.filter_queue", queueParams.FilterWhere)
+        Assert.Equal({"3", "1"}, queueParams.FilterParams.Cast(Of IDataParameter)().Select(Function(p) p.Value.ToString()).ToArray())
+        Assert.True(FO.RegistryClaimFO.IsNoArchiveFilter(FO.RegistryClaimFO.Instance.SecondPredefinedFilters.Cast(Of GARTARO.Filters.Core.NamedCustomDBFilter)().Last()))
+
+        Dim innSpec = FO.RegistryFO.F.Cast(Of GARTARO.Filters.Core.FilterItemSpec)().OfType(Of GARTARO.Filters.Core.SFISpec)().Single(Function(s) s.Title = "ИНН кредитора")
+        Dim byInn = FO.FOHelper.Filter(FO.RegistryFO.F, "ИНН", innSpec.CreateField(GARTARO.Filters.Core.CompareStringVariants.Equal, "7700000002", True))
+        Dim ds As New CreditorRegistryDS()
+        CreditorClaimBO.GetList(_manProcId, 3, 1, ds, False, New BaseFilterParams(byInn))
+        Assert.Equal(second.claim_id, ds.CreditorClaim.Single().claim_id)
+    End Sub
     Public Sub Dispose() Implements IDisposable.Dispose
         DB.CloseDatabaseConnection()
         Using server As New NpgsqlConnection(ConnectionString("postgres"))
