@@ -154,7 +154,7 @@ Namespace BO
         End Sub
 
         Private Shared Sub FillFiltered(ByVal ds As CreditorRegistryDS, ByVal condition As String, ByVal filterParams As BaseFilterParams, ByVal ParamArray values As Object())
-            Dim filter As String = BaseFilterParams.Condition(filterParams)
+            Dim filter As String = BaseFilterParams.Condition(filterParams, "CreditorClaim", "CC", "CreditorRegistry", "CR", "Contact", "C")
             If filter = String.Empty Then
                 Fill(ds, condition & " ORDER BY CR.queue, CR.part, CC.number_line", values)
                 Return
@@ -396,6 +396,30 @@ Namespace BO
         ''' <summary>True for the queues of the participants of the construction (100) and the builder's third queue (10).</summary>
         Public Shared Function IsQueueBuildings(ByVal queue As Byte) As Boolean
             Return queue = 100
+        End Function
+
+        ''' <summary>
+        ''' The date the version before the claim entered the registry, which the claim's own date
+        ''' may not precede: with createArchive (the stored claim becomes that version) the stored
+        ''' claim's date, else its previous (archived) version's; Date.MinValue without one.
+        ''' </summary>
+        Public Shared Function GetPrevDate(ByVal claim As CreditorClaimRow, ByVal createArchive As Boolean) As Date
+            Dim previousId As Object = Nothing
+            If createArchive Then
+                previousId = claim.claim_id
+            ElseIf Not claim.Isprev_idNull() Then
+                previousId = claim.prev_id
+            End If
+            If previousId Is Nothing Then Return Date.MinValue
+            Dim value As Object = New BOQuery().Value("SELECT date_in FROM CreditorClaim WHERE claim_id = @p0", previousId)
+            Return If(value Is Nothing, Date.MinValue, CDate(value))
+        End Function
+
+        ''' <summary>The date the claim's next version entered the registry, which the claim's own date may not pass; Date.MaxValue without one.</summary>
+        Public Shared Function GetNextDate(ByVal claim As CreditorClaimRow) As Date
+            If claim.Isnext_idNull() Then Return Date.MaxValue
+            Dim value As Object = New BOQuery().Value("SELECT date_in FROM CreditorClaim WHERE claim_id = @p0", claim.next_id)
+            Return If(value Is Nothing, Date.MaxValue, CDate(value))
         End Function
 
 #End Region
