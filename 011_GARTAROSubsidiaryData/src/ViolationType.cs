@@ -1,4 +1,3 @@
-using GARTARO.Domain.Entities.NsiTables;
 
 namespace GARTARO.Subsidiary.Data
 {

@@ -6,6 +6,7 @@ using System.Linq;
 using System.Text.RegularExpressions;
 using GARTARO.Subsidiary.Data.DAO;
 using GARTARO.Subsidiary.Data.Datasets;
+using GARTARO.NameDeclension.Core;
 using OBVEVO.Common;
 using OBVEVO.Domain;
 using OBVEVO.Domain.ControlPerson;
@@ -729,7 +730,7 @@ namespace GARTARO.Subsidiary.Data.BO
             
             controlType = logStr.Substring(indexPeriod).Trim();
             modeficationInfo.ControlTypeName = controlType;
-            controlType = StringUtils.GetTextToPadezh(controlType, Padezh.Tvoritelniy);
+            controlType = DeclensionUtils.GetTextToPadezh(controlType, Padezh.Ablative);
             modeficationInfo.ControlTypeNameTP = controlType;
           }
 

@@ -1,4 +1,3 @@
-using GARTARO.Domain.Entities.NsiTables;
 using System.Linq;
 using System.Text;
 
