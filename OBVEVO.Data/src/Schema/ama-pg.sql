@@ -1676,3 +1676,69 @@ CREATE TABLE acap_statement (
     datetime_created         timestamp,
     claim_sum                numeric(19,4) NOT NULL DEFAULT 0
 );
+
+-- ===== Subsidiary liability (GARTARO.Subsidiary.Data: control persons, violations, prosecutions) ===
+-- A control person is a Contact in a procedure. Inserts leave control_person_id and violation_id
+-- to the database, while copying a procedure writes MAX + 1 itself: the default takes the next
+-- number after the largest one, so both ways of numbering agree.
+CREATE TABLE ControlPerson (
+    control_person_id       integer PRIMARY KEY,
+    manproc_id              uuid NOT NULL,
+    contact_id              uuid,
+    snils                   varchar(14),
+    birthday                timestamp,
+    control_type            text,
+    start_control_date      timestamp,
+    finish_control_date     timestamp,
+    items_data              text,
+    control_types_changelog text,
+    loaded_info_source      text
+);
+CREATE FUNCTION ControlPerson_next_id() RETURNS integer LANGUAGE sql
+    AS 'SELECT COALESCE(MAX(control_person_id), 0) + 1 FROM ControlPerson';
+ALTER TABLE ControlPerson ALTER COLUMN control_person_id SET DEFAULT ControlPerson_next_id();
+-- Kinds of violations: number (the prefix of a violation's row number), name, law article.
+CREATE TABLE ViolationType (
+    violation_type_id integer PRIMARY KEY,
+    type_num          varchar(10),
+    type_name         text,
+    law_article       text
+);
+INSERT INTO ViolationType (violation_type_id, type_num, type_name, law_article) VALUES
+    (1, '1', 'Неподача (несвоевременная подача) заявления должника в арбитражный суд', 'ст. 61.12 Закона о банкротстве'),
+    (2, '2', 'Действия (бездействие), из-за которых требования кредиторов не могут быть погашены полностью', 'ст. 61.11 Закона о банкротстве');
+CREATE TABLE Violation (
+    violation_id      integer PRIMARY KEY,
+    manproc_id        uuid NOT NULL,
+    violation_type_id integer REFERENCES ViolationType (violation_type_id),
+    number_line       integer,
+    start_date        timestamp,
+    finish_date       timestamp,
+    damage_sum        numeric(19,4),
+    description       text
+);
+CREATE FUNCTION Violation_next_id() RETURNS integer LANGUAGE sql
+    AS 'SELECT COALESCE(MAX(violation_id), 0) + 1 FROM Violation';
+ALTER TABLE Violation ALTER COLUMN violation_id SET DEFAULT Violation_next_id();
+-- An application to the court against control persons; the program numbers them itself.
+CREATE TABLE Prosecution (
+    prosecution_id     integer PRIMARY KEY,
+    send_date          timestamp,
+    claim_sum          numeric(19,4),
+    prosecution_result text,
+    jud_act_date       timestamp
+);
+CREATE TABLE ProsecutionControlPerson (
+    prosecution_id    integer NOT NULL REFERENCES Prosecution (prosecution_id) ON DELETE CASCADE,
+    control_person_id integer NOT NULL REFERENCES ControlPerson (control_person_id) ON DELETE CASCADE,
+    PRIMARY KEY (prosecution_id, control_person_id)
+);
+CREATE TABLE ProsecutionViolation (
+    prosecution_id integer NOT NULL REFERENCES Prosecution (prosecution_id) ON DELETE CASCADE,
+    violation_id   integer NOT NULL REFERENCES Violation (violation_id) ON DELETE CASCADE,
+    PRIMARY KEY (prosecution_id, violation_id)
+);
+-- The last collection of control persons from the service (MimelioControlPersonBO).
+ALTER TABLE DataExchange ADD COLUMN IF NOT EXISTS control_person_task_id text;
+ALTER TABLE DataExchange ADD COLUMN IF NOT EXISTS control_person_data_hash text;
+ALTER TABLE DataExchange ADD COLUMN IF NOT EXISTS control_person_load_date timestamp;
