@@ -27,7 +27,7 @@ namespace GARTARO.Subsidiary.Forms
                 // Runs only after the control person was saved; if it fails the person stays saved
                 // and the statistic is not sent.
                 _deptorContactsBO.AddDeptorContacts(cpToSave.Contact.ContactId);
-                _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections._saSubsidiaryAddControlPerson);
+                _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.AddControlPerson);
             }
             catch (Exception ex)
             {

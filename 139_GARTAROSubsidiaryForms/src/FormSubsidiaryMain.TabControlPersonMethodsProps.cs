@@ -229,7 +229,7 @@ namespace GARTARO.Subsidiary.Forms
                         info.ControlPersons = GetControlPersonsFromMimelioPersons(mimelioPersons);
                         info.ErrorReason = string.Empty;
                         // The statistic is sent only when at least one new person is returned.
-                        _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections._saSubsidiaryGetInfoControlPersons);
+                        _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.ImportControlPerson);
                     }
                     else
                     {
@@ -728,7 +728,7 @@ namespace GARTARO.Subsidiary.Forms
         /// </summary>
         public void OnControlPersonAddressChange()
         {
-            _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections._saSubsidiaryAddControlPersonAddressAddress);
+            _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.FormSubsidiaryControlPersonAddressSaved);
         }
 
     }

@@ -312,7 +312,7 @@ namespace GARTARO.Subsidiary.Forms
 
                 // The statistic is sent whenever the worker ends without an exception, including
                 // early returns where no document was saved.
-                _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections._saSubsidiarySaveControlPersonDocument); // Сохранение справки КДЛ.
+                _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.DownloadControlPersonDocument); // Сохранение справки КДЛ.
             }
 
             worker.DoWork -= DownloadControlPersonDocument_Work;

@@ -30,7 +30,7 @@ namespace GARTARO.Subsidiary.Forms
         /// Метод, вызываемый из браузера. Открывает сайт Росреестра в браузере
         /// </summary>
         /// <returns></returns>
-        public string OpenRsit()
+        public string OpenDordador()
         {
             return OpenSite(Settings.Instance.RsitLink);
         }
@@ -39,7 +39,7 @@ namespace GARTARO.Subsidiary.Forms
         /// Метод, вызываемый из браузера. Открывает Личный кабинет Росреестра в браузере
         /// </summary>
         /// <returns></returns>
-        public string OpenRsitProfile()
+        public string OpenDordadorProfile()
         {
             return OpenSite(Settings.Instance.RsitProfileLink);
         }
@@ -47,7 +47,7 @@ namespace GARTARO.Subsidiary.Forms
         /// <summary>
         /// Метод, вызываемый из браузера. Открывает инструкцию по входу на сайт
         /// </summary>
-        public void OpenRsitWithLoginPopup()
+        public void OpenDordadorWithLoginPopup()
         {
             string url = InstructionUrlHelper.GetUrl(InstructionUrlIds.RsitLoginPopup);
             OpenSite(url);

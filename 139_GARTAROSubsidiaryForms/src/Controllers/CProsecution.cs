@@ -66,13 +66,13 @@ namespace GARTARO.Subsidiary.Forms.Controllers
                 // the warning; the statistic is sent only after the record has been stored.
                 Prosecution prosecution = JsonConvert.DeserializeObject<Prosecution>(prosecutionJson);
                 this._prosecutionBO.AddProsecution(prosecution);
-                _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.DMSectSubsdvAdd);
+                _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.AddProsecution);
                 // A second statistic is sent when the new claim links at least one controlling
                 // person; a null ControlPersonIds list throws after the record is saved, so the
                 // warning can appear even though the add succeeded.
                 if (prosecution.ControlPersonIds.Count > 0)
                 {
-                    _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.DMSectControlPersonLinkPeople);
+                    _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.AddControlPerson);
                 }
             }
             catch (Exception exc)
@@ -148,7 +148,7 @@ namespace GARTARO.Subsidiary.Forms.Controllers
 
                 if (differenceExists)
                 {
-                    _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.DMSectControlPersonLinkPeople);
+                    _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.AddControlPerson);
                 }
             }
         }

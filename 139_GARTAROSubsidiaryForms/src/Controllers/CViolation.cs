@@ -62,7 +62,7 @@ namespace GARTARO.Subsidiary.Forms.Controllers
             try
             {
                 _violationBO.AddViolation(violation);
-                _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.DMSectSubsdvAddViol);
+                _subsidiaryBridge.SendDatamartStatistic(DMStatisticSections.AddViolation);
             }
             catch (Exception exc)
             {

@@ -80,8 +80,8 @@ namespace GARTARO.Subsidiary
                 {
                     lblControlPerson.Text = string.Format("Выявлено {0} лиц{1}, контролирующ{2} должника", 
                                                           count, 
-                                                          count.GetWordEnding("о", "", ""), 
-                                                          count.GetWordEnding("ее", "их", "их"));
+                                                          StringUtils.GetWordEnding(count, "о", "", ""), 
+                                                          StringUtils.GetWordEnding(count, "ее", "их", "их"));
                 }
             }
         }
@@ -102,7 +102,7 @@ namespace GARTARO.Subsidiary
                 {
                     lblViolation.Text = string.Format("Выявлено {0} нарушен{1} на сумму {2} руб.", 
                                                       count.Count, 
-                                                      count.Count.GetWordEnding("ие", "ия", "ий"),
+                                                      StringUtils.GetWordEnding(count.Count, "ие", "ия", "ий"),
                                                       FormatMoneyValue(count.Sum));
                 }
             }
@@ -127,7 +127,7 @@ namespace GARTARO.Subsidiary
                 {
                     lblProsecution.Text = string.Format("Привлечено {0} лиц{1} к ответственности в размере {2} руб.", 
                                                         totalProsec.Count,
-                                                        totalProsec.Count.GetWordEnding("о", "а", ""), 
+                                                        StringUtils.GetWordEnding(totalProsec.Count, "о", "а", ""), 
                                                         FormatMoneyValue(totalProsec.Sum));
                 }
 
