@@ -46,17 +46,18 @@ public class SubsidiaryFormTests : IClassFixture<SchemaDatabase>
         using (var conn = _db.Open())
         using (var form = new FormSubsidiaryMain(conn, manproc, bridge))
         {
+            // The calls and JSON as the form's page (html/Forms/subsidiaryMain.index.html) makes them.
             foreach (var (last, inn) in new[] { ("Иванов", "770100000031"), ("Петров", "770100000032") })
             {
-                var contact = new ContactInfo { Lastname = last, Firstname = "Иван", Middlename = "Ильич", Inn = inn, IsPhysical = true };
                 Assert.True(form.CanAddControlPersonByInn(inn));
-                contact.ContactId = JsonConvert.DeserializeObject<Guid>(form.AddContact(JsonConvert.SerializeObject(contact)));
-                form.AddControlPerson(JsonConvert.SerializeObject(new ControlPerson { Contact = contact, ControlType = "Участник", StartControlDate = new DateTime(2020, 1, 1) }));
+                var contact = $"{{\"Lastname\":\"{last}\",\"Firstname\":\"Иван\",\"Middlename\":\"Ильич\",\"Inn\":\"{inn}\",\"IsContactPhysical\":true";
+                var contactId = JsonConvert.DeserializeObject<Guid>(form.AddContact(contact + "}"));
+                form.AddControlPerson($"{{\"Contact\":{contact},\"ContactId\":\"{contactId}\"}},\"ControlType\":\"Участник\",\"StartControlDate\":\"2020-01-01\",\"FinishControlDate\":null}}");
                 Assert.False(form.CanAddControlPersonByInn(inn));
             }
             // A person already in a prosecution is not moved again.
             var first = new GARTARO.Subsidiary.Data.BO.ControlPersonBO(conn, manproc).GetAll().Single(p => p.Contact.Lastname == "Иванов").ControlPersonId;
-            form.AddProsecution(JsonConvert.SerializeObject(new Prosecution { ClaimSum = 5m, ControlPersonIds = { first } }));
+            form.AddProsecution($"{{\"ProsecutionId\":0,\"ControlPersonIds\":[{first}],\"ViolationIds\":[],\"SendDate\":null,\"ClaimSum\":5,\"ProsecutionResult\":\"\"}}");
 
             form.MoveControlPersonsToProsecutions();
 
