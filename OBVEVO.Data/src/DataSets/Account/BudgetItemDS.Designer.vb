@@ -173,6 +173,8 @@ Partial Public Class BudgetItemDS
         
         Private columnbudget_id As System.Data.DataColumn
         
+        Private columnbudgetitem_id As System.Data.DataColumn
+        
         Private columndescription As System.Data.DataColumn
         
         Private columnitemtype_id As System.Data.DataColumn
@@ -240,6 +242,17 @@ Partial Public Class BudgetItemDS
             Get
                 Return Me.columnbudget_id
             End Get
+        End Property
+                
+        
+        Public ReadOnly Property budgetitem_idColumn() As System.Data.DataColumn
+        
+            Get
+        
+                Return Me.columnbudgetitem_id
+        
+            End Get
+        
         End Property
         
         Public ReadOnly Property descriptionColumn() As System.Data.DataColumn
@@ -311,6 +324,7 @@ Partial Public Class BudgetItemDS
             Me.column_expense = Me.Columns("_expense")
             Me.column_is_total = Me.Columns("_is_total")
             Me.columnbudget_id = Me.Columns("budget_id")
+            Me.columnbudgetitem_id = Me.Columns("budgetitem_id")
             Me.columndescription = Me.Columns("description")
             Me.columnitemtype_id = Me.Columns("itemtype_id")
             Me.columnprojected_expense = Me.Columns("projected_expense")
@@ -327,6 +341,8 @@ Partial Public Class BudgetItemDS
             Me.Columns.Add(Me.column_is_total)
             Me.columnbudget_id = New System.Data.DataColumn("budget_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnbudget_id)
+            Me.columnbudgetitem_id = New System.Data.DataColumn("budgetitem_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnbudgetitem_id)
             Me.columndescription = New System.Data.DataColumn("description", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndescription)
             Me.columnitemtype_id = New System.Data.DataColumn("itemtype_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
@@ -447,6 +463,32 @@ Partial Public Class BudgetItemDS
             End Set
         End Property
         
+        
+        
+        Public Property budgetitem_id() As System.Guid
+        
+            Get
+        
+                Try 
+        
+                    Return CType(Me(Me.tableBudgetItem.budgetitem_idColumn),System.Guid)
+        
+                Catch e As System.InvalidCastException
+        
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+        
+                End Try
+        
+            End Get
+        
+            Set
+        
+                Me(Me.tableBudgetItem.budgetitem_idColumn) = value
+        
+            End Set
+        
+        End Property
+        
         Public Property description() As String
             Get
                 Try 
@@ -542,6 +584,22 @@ Partial Public Class BudgetItemDS
         
         Public Sub Setbudget_idNull()
             Me(Me.tableBudgetItem.budget_idColumn) = System.Convert.DBNull
+        End Sub
+        
+        
+        
+        Public Function Isbudgetitem_idNull() As Boolean
+        
+            Return Me.IsNull(Me.tableBudgetItem.budgetitem_idColumn)
+        
+        End Function
+        
+        
+        
+        Public Sub Setbudgetitem_idNull()
+        
+            Me(Me.tableBudgetItem.budgetitem_idColumn) = System.Convert.DBNull
+        
         End Sub
         
         Public Function IsdescriptionNull() As Boolean
