@@ -48,9 +48,9 @@ Namespace BO.Mail
             Adapter(transaction).Update(ds.MailIn)
         End Sub
 
-        ''' <summary>Writes the letters the database update changed.</summary>
+        ''' <summary>Writes the reply link, the reply number and the report text of the changed letters, the columns release 3.96 had.</summary>
         Public Shared Sub Update396(ByVal ds As MailDS)
-            Adapter().Update(ds.MailIn)
+            Call New UpperTableAdapter("MailIn", MailInTableAdapter.SelectText, "mail_id").UpdateColumns(ds.MailIn, "MailIn", "mail_id", "reply_id", "number_reply", "report_string")
         End Sub
 
         Public Shared Sub Delete(ByVal mailId As Guid)

@@ -69,9 +69,9 @@ Namespace BO
             Adapter(transaction).Update(ds.MailOut)
         End Sub
 
-        ''' <summary>Writes the letters the database update changed.</summary>
+        ''' <summary>Writes the reply link and the report text of the changed letters, the columns releases 3.96 to 3.99.1 had.</summary>
         Public Shared Sub Update396_3991(ByVal ds As MailOutDS)
-            Adapter().Update(ds.MailOut)
+            Call New UpperTableAdapter("MailOut", MailOutTableAdapter.SelectText, "mail_id").UpdateColumns(ds.MailOut, "MailOut", "mail_id", "reply_id", "report_string", "include_report")
         End Sub
 
         Public Shared Sub Delete(ByVal mailId As Guid)

@@ -31,9 +31,16 @@ Namespace BO.Mail
             Return SaveNew(Adapter(transaction), ds.MailRegistry, "registry_id")
         End Function
 
-        ''' <summary>Saves the registers the database update made.</summary>
+        ''' <summary>Inserts the added registries with the columns release 3.96 had.</summary>
         Public Shared Sub Create396(ByVal ds As MailRegistryDS)
-            SaveNew(Adapter(), ds.MailRegistry, "registry_id")
+            Dim adapter As New UpperTableAdapter("MailRegistry", MailRegistryTableAdapter.SelectText, "registry_id")
+            For Each row As MailRegistryDS.MailRegistryRow In ds.MailRegistry.Select(Nothing, Nothing, DataViewRowState.Added)
+                adapter.Run("INSERT INTO MailRegistry (registry_id, manproc_id, registry_name, registry_number, send_date, mail_count, notes, author) " &
+                            "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)",
+                            row.registry_id, row.manproc_id, row("registry_name"), row("registry_number"), row("send_date"),
+                            row("mail_count"), row("notes"), If(row.Table.Columns.Contains("author"), row("author"), Nothing))
+                row.AcceptChanges()
+            Next
         End Sub
 
         Public Shared Sub Update(ByVal ds As MailRegistryDS)

@@ -1597,3 +1597,17 @@ ALTER TABLE Logs ADD COLUMN table_name text;
 ALTER TABLE Logs ADD COLUMN record_id uuid;
 ALTER TABLE Logs ADD COLUMN document_id uuid;
 ALTER TABLE Logs ADD COLUMN file_path text;
+
+-- ===== BO part C: correspondence, accounts, budgets ============================================
+-- Agreements, orders and other documents are MailOther rows (document_type 3, 4, 5:
+-- DBCommon.MailTypeEnum); the MailAgreement and MailOrder DataSets read them from there.
+ALTER TABLE MailOther ADD COLUMN IF NOT EXISTS has_pinned_file boolean;
+-- Who made a register of outgoing mail (AccessInspector.SetRowAuthor).
+ALTER TABLE MailRegistry ADD COLUMN IF NOT EXISTS author uuid;
+-- The identity document a new person gets (AccountCategoryBO.PassportID; category_type P).
+INSERT INTO AccountCategory (category_id, category_name, category_type) VALUES
+    ('a0000001-0000-0000-0000-000000000000', 'Паспорт гражданина Российской Федерации', 'P');
+-- A procedure's budget, the ids of its lines and of the kinds of lines.
+ALTER TABLE Budget ADD COLUMN IF NOT EXISTS manproc_id uuid;
+ALTER TABLE BudgetItem ADD COLUMN IF NOT EXISTS budgetitem_id uuid PRIMARY KEY;
+ALTER TABLE BudgetItemType ADD COLUMN IF NOT EXISTS itemtype_id uuid PRIMARY KEY;

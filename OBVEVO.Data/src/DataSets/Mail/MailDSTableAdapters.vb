@@ -7,7 +7,7 @@ Namespace MailDSTableAdapters
         Public Const SelectText As String = "SELECT MailIn.* FROM MailIn"
 
         ''' <summary>Incoming letters that no outgoing letter answers yet.</summary>
-        Private Const WithoutReply As String = "MailIn.reply_id IS NULL"
+        Private Const NotAnswered As String = "MailIn.reply_id IS NULL"
 
         Public Sub New()
             MyBase.New("MailIn", SelectText, "mail_id")
@@ -52,7 +52,7 @@ Namespace MailDSTableAdapters
         ''' one), only those not yet answered when asked, and the letter with the given id in any case.
         ''' </summary>
         Public Function FillForReply(ByVal table As MailDS.MailInDataTable, ByVal manProcId As Guid, ByVal sinceDate As Date?, ByVal mailId As Guid, ByVal withoutReply As Boolean) As Integer
-            Return FillWhere(table, "MailIn.manproc_id = @p0 AND ((MailIn.receipt_date >= @p1 OR @p2) AND (" & If(withoutReply, WithoutReply, "TRUE") & ") OR MailIn.mail_id = @p3) ORDER BY MailIn.receipt_date",
+            Return FillWhere(table, "MailIn.manproc_id = @p0 AND ((MailIn.receipt_date >= @p1 OR @p2) AND (" & If(withoutReply, NotAnswered, "TRUE") & ") OR MailIn.mail_id = @p3) ORDER BY MailIn.receipt_date",
                              manProcId, If(sinceDate, Date.MinValue).Date, Not sinceDate.HasValue, mailId)
         End Function
 

@@ -7,7 +7,7 @@ Namespace MailOutDSTableAdapters
         Public Const SelectText As String = "SELECT MailOut.* FROM MailOut"
 
         ''' <summary>Outgoing letters that no incoming letter answers yet.</summary>
-        Private Const WithoutReply As String = "MailOut.reply_id IS NULL"
+        Private Const NotAnswered As String = "MailOut.reply_id IS NULL"
 
         Public Sub New()
             MyBase.New("MailOut", SelectText, "mail_id")
@@ -58,7 +58,7 @@ Namespace MailOutDSTableAdapters
         ''' only those not yet answered when asked, and the letter with the given id in any case.
         ''' </summary>
         Public Function FillForReply(ByVal table As MailOutDS.MailOutDataTable, ByVal manProcId As Guid, ByVal sinceDate As Date?, ByVal mailId As Guid, ByVal withoutReply As Boolean) As Integer
-            Return FillWhere(table, "MailOut.manproc_id = @p0 AND ((MailOut.send_date >= @p1 OR @p2) AND (" & If(withoutReply, WithoutReply, "TRUE") & ") OR MailOut.mail_id = @p3) ORDER BY MailOut.send_date",
+            Return FillWhere(table, "MailOut.manproc_id = @p0 AND ((MailOut.send_date >= @p1 OR @p2) AND (" & If(withoutReply, NotAnswered, "TRUE") & ") OR MailOut.mail_id = @p3) ORDER BY MailOut.send_date",
                              manProcId, If(sinceDate, Date.MinValue).Date, Not sinceDate.HasValue, mailId)
         End Function
 

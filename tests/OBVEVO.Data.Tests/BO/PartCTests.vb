@@ -1,0 +1,217 @@
+Imports System.Data.SqlClient
+Imports System.IO
+Imports Npgsql
+Imports OBVEVO.Common.CS
+Imports OBVEVO.Data
+Imports OBVEVO.Data.BO
+Imports OBVEVO.Data.BO.Mail
+
+''' <summary>
+''' The BOs of correspondence, accounts, meetings, estate and documents on a PostgreSQL database
+''' made from Schema/ama-pg.sql (server from AMA_TEST_PGHOST/PORT/USER/PASSWORD, defaults
+''' localhost/5432/postgres/postgres; one new database per test, dropped afterwards).
+''' </summary>
+Public Class PartCTests
+    Implements IDisposable
+
+    Private ReadOnly _database As String = "ama_test_" & Guid.NewGuid().ToString("N")
+    Private ReadOnly _manProcId As Guid = Guid.NewGuid()
+
+    Private Shared Function Env(name As String, defaultValue As String) As String
+        Dim value = Environment.GetEnvironmentVariable(name)
+        Return If(String.IsNullOrEmpty(value), defaultValue, value)
+    End Function
+
+    Private Shared Function ConnectionString(database As String) As String
+        Return New NpgsqlConnectionStringBuilder() With {.Host = Env("AMA_TEST_PGHOST", "localhost"), .Port = Integer.Parse(Env("AMA_TEST_PGPORT", "5432")),
+            .Username = Env("AMA_TEST_PGUSER", "postgres"), .Password = Env("AMA_TEST_PGPASSWORD", "postgres"), .Database = database, .Pooling = False}.ToString()
+    End Function
+
+    Private Shared Sub OnServer(sql As String)
+        Using server As New NpgsqlConnection(ConnectionString("postgres"))
+            server.Open()
+            Using command As New NpgsqlCommand(sql, server)
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Public Sub New()
+        OnServer("CREATE DATABASE " & _database)
+        DB.g_Connection = New NpgsqlConnection(ConnectionString(_database))
+        DB.g_Connection.Open()
+        Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")))
+    End Sub
+
+    Private Shared Sub Execute(sql As String)
+        Using command = DB.g_Connection.CreateCommand()
+            command.CommandText = sql
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DB.CloseDatabaseConnection()
+        OnServer("DROP DATABASE IF EXISTS " & _database & " WITH (FORCE)")
+    End Sub
+
+    Private Function NewMailOut(number As String, sent As Date, Optional isList As Boolean = False) As Guid
+        Dim ds As New MailOutDS()
+        Dim row = MailOutBO.NewMailOutRow(ds)
+        row.manproc_id = _manProcId
+        row.mail_number = number
+        row.send_date = sent
+        row.is_list = isList
+        ds.MailOut.AddMailOutRow(row)
+        Return MailOutBO.Create(ds)
+    End Function
+
+    <Fact>
+    Public Sub OutgoingMailIsNumberedAfterTheGreatestSingleLetterAndCountedPerYear()
+        Assert.Equal("1", MailOutBO.GetNextMailNumber(_manProcId))
+        NewMailOut("7", New Date(2023, 12, 30))
+        NewMailOut("12/АУ", New Date(2024, 2, 1))
+        NewMailOut("40", New Date(2024, 3, 1), isList:=True)
+
+        Assert.Equal("13", MailOutBO.GetNextMailNumber(_manProcId))
+        Assert.Equal(13L, MailOutBO.GetNextMailNumberSimply(_manProcId))
+        Assert.Equal(3L, MailOutBO.GetCountMail(_manProcId))
+        Dim in2024 = New SimpleTimeProviderAt(New Date(2024, 6, 1))
+        Assert.Equal(2L, MailOutBO.GetCountMailInYear(_manProcId, in2024))
+    End Sub
+
+    <Fact>
+    Public Sub OutgoingMailGoesIntoANumberedRegisterAndOutAgain()
+        Dim first = NewMailOut("1", Date.Today)
+        Dim second = NewMailOut("2", Date.Today)
+        Dim ds As New MailRegistryDS()
+        Dim registry = MailRegistryBO.NewMailRegistryRow(ds)
+        registry.manproc_id = _manProcId
+        registry.registry_number = CInt(MailRegistryBO.GetNextRegistryNumber(_manProcId))
+        registry.mail_count = 2
+        ds.MailRegistry.AddMailRegistryRow(registry)
+        Dim registryId = MailRegistryBO.Create(ds)
+        MailOutBO.AddMailOutMailRegistry(registryId, first)
+        MailOutBO.AddMailOutMailRegistry(registryId, second)
+
+        Assert.Equal(2L, MailRegistryBO.GetNextRegistryNumber(_manProcId))
+        Dim letters = MailOutBO.GetMailByMailRegistryID(_manProcId, registryId)
+        Assert.Equal(2, letters.MailOut.Count)
+        letters.MailOut.Single(Function(r) r.mail_id = first).Delete()
+        MailOutBO.RemoveFromMailRegistry(letters, _manProcId, registryId)
+        MailRegistryBO.UpdateMailCountByRegistryId(_manProcId, registryId, MailRegistryBO.GetMailCountByRegistryId(_manProcId, registryId) - 1)
+
+        Assert.Equal({second}, MailOutBO.GetMailByMailRegistryID(_manProcId, registryId).MailOut.Select(Function(r) r.mail_id))
+        Assert.Single(MailOutBO.GetById(first).MailOut)
+        Assert.Equal(1, MailRegistryBO.GetMailCountByRegistryId(_manProcId, registryId))
+    End Sub
+
+    <Fact>
+    Public Sub AnAnsweredRequestLeavesTheListsOfLettersWithoutReplyAndShowsInTheRegister()
+        Dim request = NewMailOut("5", New Date(2024, 3, 1))
+        Dim other = NewMailOut("6", New Date(2024, 3, 2))
+        Dim incoming As New MailDS()
+        Dim answer = MailInBO.NewMailInRow(incoming)
+        answer.manproc_id = _manProcId
+        answer.mail_number = MailInBO.GetNextMailInNumber(_manProcId)
+        answer.receipt_date = New Date(2024, 3, 20)
+        answer.sender = "ФНС"
+        answer.reply_id = request
+        incoming.MailIn.AddMailInRow(answer)
+        MailInBO.Create(incoming)
+        Dim out = MailOutBO.GetById(request)
+        out.MailOut(0).reply_id = answer.mail_id
+        out.MailOut(0).document_name = "Запрос"
+        out.MailOut(0).type_request = 3
+        MailOutBO.Update(out)
+
+        Assert.Equal({other}, MailOutBO.GetWithoutReplyByManProcIdAndSendDate(_manProcId, New Date(2024, 1, 1)).MailOut.Select(Function(r) r.mail_id))
+        Assert.Equal(2, MailOutBO.GetWithoutReplyByManProcIdAndMailId(_manProcId, request).MailOut.Count)
+        Dim register = MailInBO.GetByFilter(_manProcId, " WHERE MailIn.sender LIKE @fsender01", New ArrayList From {New SqlParameter("@fsender01", "Ф%")})
+        MailInBO.SetReplyForMailIn(_manProcId, register)
+        Assert.Equal("№ 5. Запрос от " & New Date(2024, 3, 1).ToShortDateString(), register.MailIn.Single()._reply)
+        Dim reply = MailInBO.GetWithReplyWithRequestType(_manProcId).Single()
+        Assert.Equal({"Запрос", "3", "ФНС"}, {reply.Title, reply.RequestType.ToString(), reply.Sender})
+
+        MailInBO.ClearReplyByMailOutId(_manProcId, request)
+        Assert.Empty(MailInBO.GetByManProcIdAndReplyId(_manProcId, request).MailIn)
+    End Sub
+
+    <Fact>
+    Public Sub AgreementsOrdersAndOtherDocumentsAreNumberedEachInTheirKind()
+        For Each number In {"1", "2"}
+            Dim ds As New MailOrderDS()
+            Dim order = MailOrderBO.NewMailOrderRow(ds)
+            order.manproc_id = _manProcId
+            order.mail_number = number
+            ds.MailOrder.AddMailOrderRow(order)
+            MailOrderBO.Create(ds)
+        Next
+        Assert.Equal(3L, MailOrderBO.GetNextMailNumber(_manProcId))
+        Assert.Equal(1L, MailOtherBO.GetNextMailNumber(_manProcId))
+        Assert.Equal(1L, MailAgreementBO.GetNextMailNumber(_manProcId))
+        Assert.Equal(2, MailOtherBO.GetAll(_manProcId, DBCommon.MailTypeEnum.MailOrder).MailOther.Count)
+        Assert.Empty(MailAgreementBO.GetByFilter(_manProcId, "", New ArrayList()).MailAgreement)
+    End Sub
+
+    Private Function NewAccount(name As String, group As AccountBO.AccountGroups, startBalance As Decimal) As Guid
+        Dim ds As New AccountDS()
+        Dim account = AccountBO.NewAccountRow(ds)
+        account.manproc_id = _manProcId
+        account.account_name = name
+        account.account_group = group
+        ds.Account.AddAccountRow(account)
+        Return AccountBO.Create(ds, startBalance)
+    End Function
+
+    Private Shared Sub AddOperation(accountId As Guid, type As DBCommon.AccountingTypeEnum, amount As Decimal, paid As Date, confirmed As Boolean, Optional mergeId As Guid? = Nothing)
+        Dim ds As New AccountDS()
+        Dim row = AccountTransactionBO.NewAccountTransactionRow(ds)
+        row.account_id = accountId
+        row.transaction_type = type
+        row.amount = amount
+        row.payment_date = paid
+        row.outcome_is_confirmed = confirmed
+        If mergeId.HasValue Then row.merge_id = mergeId.Value
+        ds.AccountTransaction.AddAccountTransactionRow(row)
+        AccountTransactionBO.Update(ds)
+    End Sub
+
+    <Fact>
+    Public Sub AnAccountsBalanceCountsItsIncomesAndOnlyItsConfirmedExpensesAndTransfers()
+        Dim main = NewAccount("Основной", AccountBO.AccountGroups.Main, 100D)
+        Dim deposits = NewAccount("Задатки", AccountBO.AccountGroups.Claims, 0D)
+        AddOperation(main, DBCommon.AccountingTypeEnum.Income, 1000D, New Date(2024, 1, 10), False)
+        AddOperation(main, DBCommon.AccountingTypeEnum.Outcome, -300D, New Date(2024, 1, 20), True)
+        AddOperation(main, DBCommon.AccountingTypeEnum.Outcome, -50D, New Date(2024, 1, 21), False)
+        Dim merge = Guid.NewGuid()
+        AddOperation(deposits, DBCommon.AccountingTypeEnum.Transfer, -200D, New Date(2024, 2, 1), True, merge)
+        AddOperation(main, DBCommon.AccountingTypeEnum.Transfer, 200D, New Date(2024, 2, 1), True, merge)
+
+        Assert.Equal(1000D, AccountBO.CalculateRestAmount(main, Date.MaxValue.Date))
+        Assert.Equal(700D, AccountBO.CalculateRestAmount(main, New Date(2024, 1, 31))) ' the opening balance is dated the day the account was made
+        Dim view = AccountTransactionBO.GetAll(_manProcId, main, True).AccountingAll
+        Assert.Equal(1000D, view(0).balance)
+        Assert.Equal(4, AccountTransactionBO.GetAll(_manProcId, main, False).AccountingAll.Count)
+        Assert.Equal(800D, AccountTransactionBO.GetAll(_manProcId, Guid.Empty, True).AccountingAll(0).balance)
+        Assert.Equal("Остаток", AccountTransactionBO.GetBalanceGridTableData(_manProcId).BalanceGridData(2).balance_name)
+        Dim transfer = AccountTransactionBO.GetById(AccountTransactionBO.GetByAccountId(deposits).AccountTransaction.Single(Function(r) r.transaction_type = 3).transaction_id)
+        Assert.Equal({-200D, 200D}, transfer.AccountTransaction.Select(Function(r) r.amount))
+        Assert.Equal(300D, New AccountTransactionBO.OutcomeCalculator(_manProcId).CalcTotalAtDate(New Date(2024, 12, 31), Nothing))
+    End Sub
+
+    ''' <summary>A clock that stands at one moment.</summary>
+    Private Class SimpleTimeProviderAt
+        Implements ITimeProvider
+        Private ReadOnly _now As Date
+        Public Sub New(now As Date)
+            _now = now
+        End Sub
+        Public ReadOnly Property Now As Date Implements ITimeProvider.Now
+            Get
+                Return _now
+            End Get
+        End Property
+    End Class
+
+End Class
