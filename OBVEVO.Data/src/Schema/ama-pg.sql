@@ -1611,3 +1611,43 @@ INSERT INTO AccountCategory (category_id, category_name, category_type) VALUES
 ALTER TABLE Budget ADD COLUMN IF NOT EXISTS manproc_id uuid;
 ALTER TABLE BudgetItem ADD COLUMN IF NOT EXISTS budgetitem_id uuid PRIMARY KEY;
 ALTER TABLE BudgetItemType ADD COLUMN IF NOT EXISTS itemtype_id uuid PRIMARY KEY;
+
+-- ===== BO part C: meetings, documents, court acts =============================================
+-- The groups of documents by their id (10, 13 creditors' meetings, 14, 15 meetings on
+-- buildings, 16 workers', 17 committee; "Бланки" and "Шапки" hold blanks and headers).
+ALTER TABLE DocumentGroup ADD COLUMN IF NOT EXISTS documentgroup_id uuid PRIMARY KEY;
+-- Templates taken out of the lists, and the system template a user's one was made from.
+ALTER TABLE Document ADD COLUMN IF NOT EXISTS excluded boolean;
+ALTER TABLE Document ADD COLUMN IF NOT EXISTS ref_document_id uuid;
+-- A generated document keeps its file's bytes (compressed when zipped_data) and the content of
+-- the generation it came from.
+ALTER TABLE DocumentArchive ALTER COLUMN document TYPE bytea USING NULL;
+ALTER TABLE DocumentArchive ALTER COLUMN zipped_data TYPE boolean USING NULL;
+ALTER TABLE DocumentArchive ALTER COLUMN last_updated TYPE timestamp USING NULL;
+ALTER TABLE DocumentArchive ADD COLUMN IF NOT EXISTS generation_data bytea;
+-- The parameters of a document template (the parameters themselves stand in Params).
+CREATE TABLE DocumentParams (
+    document_id uuid NOT NULL,
+    param_id uuid NOT NULL,
+    parent_id uuid,
+    parent_action_id uuid,
+    PRIMARY KEY (document_id, param_id)
+);
+-- The values the parameters took in the documents generated in a procedure's actions.
+CREATE TABLE DocumentParamValues (
+    value_id uuid PRIMARY KEY,
+    manproc_id uuid,
+    action_id uuid,
+    document_id uuid,
+    param_id uuid,
+    param_value text,
+    generation_date timestamp
+);
+-- What the court acts tell (GARTARO.Domain.CourtDocInfo).
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS name text;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS publish_date timestamp;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS include_type integer;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS case_number text;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS in_file_storage boolean;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS casebook_doc_id uuid;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS is_claims_saved boolean;

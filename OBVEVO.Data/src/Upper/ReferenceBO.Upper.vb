@@ -1,29 +1,5 @@
 Namespace BO
 
-    ''' <summary>The parameters of the document templates (DocumentParams rows).</summary>
-    Partial Public NotInheritable Class ParamBO
-
-        Public Shared Function GetAll() As ParamsDS
-            Dim result As New ParamsDS()
-            Dim adapter As New UpperTableAdapter("DocumentParams", "SELECT P.* FROM DocumentParams AS P", "document_id", "param_id", "parent_id")
-            adapter.Fill(result.Params, Nothing)
-            Return result
-        End Function
-
-    End Class
-
-    ''' <summary>The documents of the groups of templates (DocumentGroupValues rows).</summary>
-    Partial Public NotInheritable Class DocumentGroupValuesBO
-
-        Public Shared Function GetAll() As DocumentGroupValuesDS
-            Dim result As New DocumentGroupValuesDS()
-            Dim adapter As New UpperTableAdapter("DocumentGroupValues", "SELECT DGV.* FROM DocumentGroupValues AS DGV", "document_id", "documentgroup_id")
-            adapter.Fill(result.DocumentGroupValues, Nothing)
-            Return result
-        End Function
-
-    End Class
-
     ''' <summary>The documents of the actions of the procedure types (ActionDocument rows).</summary>
     Partial Public NotInheritable Class ActionDocumentBO
 
@@ -94,33 +70,4 @@ Namespace BO
 
     End Class
 
-    ''' <summary>The representatives at the meetings (AssemblyRepresentative rows).</summary>
-    Partial Public NotInheritable Class AssemblyRepresentativeBO
-
-        Public Shared Sub Delete(ByVal reprId As Guid)
-            Dim adapter As New UpperTableAdapter("AssemblyRepresentative", "SELECT AR.* FROM AssemblyRepresentative AS AR", "repr_id")
-            adapter.Run("DELETE FROM AssemblyRepresentative WHERE repr_id = @p0", reprId)
-        End Sub
-
-    End Class
-
 End Namespace
-
-''' <summary>The court acts of the procedures (CourtDocuments rows); callers name it OBVEVO.Data.CourtDocumentsBO.</summary>
-Partial Public NotInheritable Class CourtDocumentsBO
-
-    Private Shared Function Adapter() As UpperTableAdapter
-        Return New UpperTableAdapter("CourtDocuments", "SELECT CD.* FROM CourtDocuments AS CD", "id")
-    End Function
-
-    Public Shared Function GetAll() As CourtDocumentsDS
-        Dim result As New CourtDocumentsDS()
-        Adapter().Fill(result.CourtDocuments, Nothing)
-        Return result
-    End Function
-
-    Public Shared Sub DeleteById(ByVal id As Guid)
-        Adapter().Run("DELETE FROM CourtDocuments WHERE id = @p0", id)
-    End Sub
-
-End Class

@@ -200,6 +200,67 @@ Public Class PartCTests
         Assert.Equal(300D, New AccountTransactionBO.OutcomeCalculator(_manProcId).CalcTotalAtDate(New Date(2024, 12, 31), Nothing))
     End Sub
 
+    Private Function NewMeeting(type As AssemblyType, held As Date, done As Boolean) As Guid
+        Dim ds As New AssemblyDS()
+        Dim row = AssemblyBO.NewAssemblyDatesRow(ds)
+        row.manproc_id = _manProcId
+        row.type = type
+        row.assembly_date = held
+        row.done = done
+        row.incomplete = Not done
+        ds.Assembly.AddAssemblyRow(row)
+        Return AssemblyBO.Create(ds)
+    End Function
+
+    <Fact>
+    Public Sub AMeetingIsTheCurrentOfItsKindAndTheEarliestHeldCreditorsMeetingIsTheFirst()
+        Dim managerId = Guid.NewGuid(), procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), deptorId = Guid.NewGuid()
+        Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES ('{0}', '{1}', '{2}', '{3}')", _manProcId, managerId, procedureId, deptorId))
+        Dim failed = NewMeeting(AssemblyType.Creditors, New Date(2024, 1, 10), False)
+        Dim held = NewMeeting(AssemblyType.Creditors, New Date(2024, 2, 10), True)
+        Dim session = NewMeeting(AssemblyType.Committee, New Date(2024, 3, 1), True)
+        ManagerProcedureBO.SetCurrentAssemblyIdByType(managerId, procedureId, deptorId, session, AssemblyType.Committee)
+        ManagerProcedureBO.SetCurrentAssemblyIdByType(managerId, procedureId, deptorId, held, AssemblyType.Creditors)
+
+        Assert.Equal(session, AssemblyBO.GetCurrentAssemblyID(_manProcId, AssemblyType.Committee))
+        Assert.Equal(held, AssemblyBO.GetCurrentAssemblyWithoutType(_manProcId).assembly_id)
+        Assert.Equal(AssemblyType.Committee, AssemblyBO.GetAssemblyType(session))
+        Assert.Equal(held, AssemblyBO.GetFirstDoneAssembly(_manProcId, AssemblyType.Creditors).Assembly.Single().assembly_id)
+        Assert.Equal(failed, AssemblyBO.GetFirstDoneOrIncompleteAssembly(_manProcId, AssemblyType.Creditors).Assembly.Single().assembly_id)
+        AssemblyBO.UpdateIsFirstMeeting(_manProcId)
+        Assert.Equal({failed}, AssemblyBO.GetAssembliesByManProcID(_manProcId).Assembly.Where(Function(a) a.is_first_assembly).Select(Function(a) a.assembly_id))
+        Assert.True(AssemblyBO.Delete(AssemblyBO.GetByID(session).Assembly(0), True))
+        Assert.Equal(Guid.Empty, AssemblyBO.GetCurrentAssemblyID(_manProcId, AssemblyType.Committee))
+    End Sub
+
+    <Fact>
+    Public Sub AnAgendaQuestionGoesOnTheBallotDocumentOfItsKind()
+        Dim userBallot = Guid.NewGuid()
+        Dim simple As New AssemblyBO.AgendaItem() With {.Title = "Отчёт", .BulletinType = Domain.CreditorMeetings.Agenda.BulletinTypes.Bulletin1}
+        Dim own As New AssemblyBO.AgendaItem() With {.Title = "Иное", .BulletinType = Domain.CreditorMeetings.Agenda.BulletinTypes.BulletinUser, .IdBulletinUser = userBallot}
+        Dim agenda = {simple, own}
+
+        Assert.Equal({own}, DBCommon.GetListAgendaByDocID(agenda, userBallot).Cast(Of AssemblyBO.AgendaItem)())
+        Dim simpleBallot = DBCommon.GetDocumentIdByBylletin(simple.BulletinType, Guid.Empty)
+        Assert.Equal({simple}, DBCommon.GetListAgendaByDocID(agenda, simpleBallot).Cast(Of AssemblyBO.AgendaItem)())
+        Assert.Equal("Бюллетень №1 (простой)", DBCommon.BulletinName(simple.BulletinType, Guid.Empty))
+        Assert.Empty(DBCommon.GetListAgendaByDocID(New AssemblyBO.AgendaItem() {}, userBallot))
+    End Sub
+
+    <Fact>
+    Public Sub ACourtActIsFoundByItsDayAndItsFileUnderTheFileStoreRoot()
+        Dim info As New GARTARO.Domain.CourtDocInfo() With {.ManprocId = _manProcId, .Name = "Решение", .PublishDate = New Date(2024, 5, 6, 14, 0, 0), .FilePath = "acts\решение.pdf", .InFileStorage = True}
+        Dim id = CourtDocumentsBO.Create(info)
+
+        Dim found = CourtDocumentsBO.GetCourtDocByDateAndManProcId(New Date(2024, 5, 6), _manProcId)
+        Assert.Equal(id, found.ID)
+        Assert.Null(CourtDocumentsBO.GetCourtDocByDateAndManProcId(New Date(2024, 5, 7), _manProcId))
+        Assert.Equal(Path.Combine(Common.Settings.Instance.AFMRoot, "acts\решение.pdf"), CourtDocumentsBO.GetCourtDocFullPath(found))
+        found.FilePath = Path.Combine(Path.GetTempPath(), "a.pdf")
+        CourtDocumentsBO.UpdateCourtDocById(found)
+        Assert.Equal(found.FilePath, CourtDocumentsBO.GetCourtDocList(_manProcId, True).Single().FilePath)
+    End Sub
+
     ''' <summary>A clock that stands at one moment.</summary>
     Private Class SimpleTimeProviderAt
         Implements ITimeProvider

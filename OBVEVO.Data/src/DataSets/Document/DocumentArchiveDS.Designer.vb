@@ -314,7 +314,7 @@ Partial Public Class DocumentArchiveDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddDocumentArchiveRow(ByVal action_id As System.Guid, ByVal d_name As String, ByVal date_created As Date, ByVal document As String, ByVal document_id As System.Guid, ByVal document_name As String, ByVal id As System.Guid, ByVal last_updated As String, ByVal manproc_id As System.Guid, ByVal row_id As System.Guid, ByVal type As Short, ByVal zipped_data As String) As DocumentArchiveRow
+        Public Overloads Function AddDocumentArchiveRow(ByVal action_id As System.Guid, ByVal d_name As String, ByVal date_created As Date, ByVal document As Byte(), ByVal document_id As System.Guid, ByVal document_name As String, ByVal id As System.Guid, ByVal last_updated As Date, ByVal manproc_id As System.Guid, ByVal row_id As System.Guid, ByVal type As Short, ByVal zipped_data As Boolean) As DocumentArchiveRow
             Dim rowDocumentArchiveRow As DocumentArchiveRow = CType(Me.NewRow,DocumentArchiveRow)
             rowDocumentArchiveRow.ItemArray = New Object() {action_id, d_name, date_created, document, document_id, document_name, id, last_updated, manproc_id, row_id, type, zipped_data}
             Me.Rows.Add(rowDocumentArchiveRow)
@@ -467,10 +467,10 @@ Partial Public Class DocumentArchiveDS
             End Set
         End Property
         
-        Public Property document() As String
+        Public Property document() As Byte()
             Get
                 Try 
-                    Return CType(Me(Me.tableDocumentArchive.documentColumn),String)
+                    Return CType(Me(Me.tableDocumentArchive.documentColumn),Byte())
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -519,10 +519,10 @@ Partial Public Class DocumentArchiveDS
             End Set
         End Property
         
-        Public Property last_updated() As String
+        Public Property last_updated() As Date
             Get
                 Try 
-                    Return CType(Me(Me.tableDocumentArchive.last_updatedColumn),String)
+                    Return CType(Me(Me.tableDocumentArchive.last_updatedColumn),Date)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -571,10 +571,10 @@ Partial Public Class DocumentArchiveDS
             End Set
         End Property
         
-        Public Property zipped_data() As String
+        Public Property zipped_data() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableDocumentArchive.zipped_dataColumn),String)
+                    Return CType(Me(Me.tableDocumentArchive.zipped_dataColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
