@@ -38,19 +38,6 @@ Namespace BO
 
     End Class
 
-    ''' <summary>The groups of estate items (ItemGroup rows).</summary>
-    Partial Public NotInheritable Class ItemGroupBO
-
-        ''' <summary>A new group row of the data set (not yet added) with a new id, made by the user.</summary>
-        Public Shared Function NewItemGroupRow(ByVal ds As ItemGroupDS) As ItemGroupDS.ItemGroupRow
-            Dim row As ItemGroupDS.ItemGroupRow = ds.ItemGroup.NewItemGroupRow()
-            row.group_id = Guid.NewGuid()
-            row.iscustom = True
-            Return row
-        End Function
-
-    End Class
-
     ''' <summary>The objects under construction of builder debtors (Building rows).</summary>
     Partial Public NotInheritable Class BuildingBO
 

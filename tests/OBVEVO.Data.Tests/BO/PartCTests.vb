@@ -261,6 +261,46 @@ Public Class PartCTests
         Assert.Equal(found.FilePath, CourtDocumentsBO.GetCourtDocList(_manProcId, True).Single().FilePath)
     End Sub
 
+    <Fact>
+    Public Sub AProceduresEstateListsTheSystemGroupsItsOwnGroupsAndTheirItemsByNumber()
+        Dim buildings = DBCommon.GetGuid(DBCommon.SystemItemGroups.Buildings)
+        Dim groups As New ItemGroupDS()
+        Dim offices = ItemGroupBO.NewItemGroupRow(groups)
+        offices.name = "Офисы"
+        offices.manproc_id = _manProcId
+        offices.parent_group_id = buildings
+        groups.ItemGroup.AddItemGroupRow(offices)
+        Dim elsewhere = ItemGroupBO.NewItemGroupRow(groups)
+        elsewhere.name = "Склады"
+        elsewhere.manproc_id = Guid.NewGuid()
+        groups.ItemGroup.AddItemGroupRow(elsewhere)
+        ItemGroupBO.Create(groups)
+
+        Dim listed = ItemGroupBO.GetList(_manProcId).ItemGroup
+        Assert.Contains(listed, Function(g) g.group_id = buildings)
+        Assert.Contains(listed, Function(g) g.group_id = offices.group_id)
+        Assert.DoesNotContain(listed, Function(g) g.group_id = elsewhere.group_id OrElse g.is_personal_property_group)
+        Assert.Equal({offices.group_id}, ItemGroupBO.GetSubGroup(_manProcId, buildings).ItemGroup.Select(Function(g) g.group_id))
+        Assert.True(ItemGroupBO.Exists(_manProcId, "офисы"))
+
+        For Each name In {"Здание А", "Здание Б"}
+            Dim items As New ItemListDS()
+            Dim item = ItemListBO.NewItemListRow(items)
+            item.manproc_id = _manProcId
+            item.group_id = offices.group_id
+            item.name = name
+            item.item_number = ItemListBO.GetLastNumber(_manProcId) + 1
+            item.price_balance = 500D
+            items.ItemList.AddItemListRow(item)
+            ItemListBO.Create(items)
+        Next
+        Dim inGroup = ItemListBO.GetByGroup(_manProcId, offices.group_id).ItemList
+        Assert.Equal({1, 2}, inGroup.Select(Function(r) r.item_number))
+        Assert.Equal("Офисы", inGroup(0).g_name)
+        Assert.Equal(1000D, ItemListBO.GetBalancePrice(_manProcId))
+        Assert.Equal(CInt(GARTARO.Domain.BiddingItemCategories.Immovable), ItemListBO.GetBiddingCategoryByGroup(offices))
+    End Sub
+
     ''' <summary>A clock that stands at one moment.</summary>
     Private Class SimpleTimeProviderAt
         Implements ITimeProvider
