@@ -1651,3 +1651,24 @@ ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS case_number text;
 ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS in_file_storage boolean;
 ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS casebook_doc_id uuid;
 ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS is_claims_saved boolean;
+
+-- ===== BO part C: plans, tasks, messages ========================================================
+-- The tasks of the planning calendar as GARTARO.Domain.Appointment holds them (columns as 032's
+-- ProcedurePlanningDao writes them; ref_id is the action or meeting a task stands for).
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS appointment_id uuid PRIMARY KEY;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS description text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS law_text text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS notes text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS debtor_name text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS ref_id uuid;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS priority integer;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS tag integer;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS updated_date timestamp;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS is_unread boolean;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS url text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS address text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS hearing_place text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS casenumber text;
+-- Whose message list a message stands in, and the messages the user deleted.
+ALTER TABLE Messages ADD COLUMN IF NOT EXISTS user_id uuid;
+ALTER TABLE Messages ADD COLUMN IF NOT EXISTS is_deleted boolean;

@@ -301,6 +301,39 @@ Public Class PartCTests
         Assert.Equal(CInt(GARTARO.Domain.BiddingItemCategories.Immovable), ItemListBO.GetBiddingCategoryByGroup(offices))
     End Sub
 
+    <Fact>
+    Public Sub AnActionOfThePlanIsDatedByItsRuleAndItsTaskDoneMarksItDone()
+        Dim procedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start) VALUES ('{0}', '{1}', '{2}', '{3}', '2024-01-10')",
+                              _manProcId, Guid.NewGuid(), procedureType, Guid.NewGuid()))
+        Dim actions As New ActionDS()
+        Dim action = ActionBO.NewContactRow(actions)
+        action.procedure_id = procedureType
+        action.name = "Опубликовать сообщение"
+        action.deadline = 1
+        action.from_date = "procedure_start"
+        action.skip_days = 5
+        action.preposition_of_time = "Через"
+        actions.Action.AddActionRow(action)
+        ActionBO.Create(actions)
+        Dim procedure = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
+        Dim user As New GARTARO.Domain.User() With {.Id = Guid.NewGuid(), .Login = "manager"}
+
+        AppointmentBO.CreateAppointmentsByManProc(procedure, ActionBO.GetByProcedureId(procedureType), user)
+        ActionStatusBO.InsertActionStatuses(Nothing, ActionBO.GetByProcedureId(procedureType), _manProcId)
+
+        Dim task = AppointmentBO.DSToList(AppointmentBO.GetAppoinmentsByManProcID(_manProcId)).Single()
+        Assert.Equal(New Date(2024, 1, 15), task.AppointmentDate)
+        Assert.Equal(action.action_id, task.RefID)
+        Assert.Equal(New Date(2024, 1, 15), ActionStatusBO.GetByID(_manProcId, action.action_id).ActionStatus.Single().planned_date)
+        task.Done = True
+        AppointmentBO.UpdateAppointment(task)
+        AppointmentBO.UpdateActionByAppointment(task)
+        Assert.True(ActionStatusBO.GetByID(_manProcId, action.action_id).ActionStatus.Single().done_action)
+        AppointmentBO.DeleteByActionID(_manProcId, action.action_id)
+        Assert.Empty(AppointmentBO.GetAppointmentsForDate(New Date(2024, 1, 15)))
+    End Sub
+
     ''' <summary>A clock that stands at one moment.</summary>
     Private Class SimpleTimeProviderAt
         Implements ITimeProvider
