@@ -334,6 +334,31 @@ Public Class PartCTests
         Assert.Empty(AppointmentBO.GetAppointmentsForDate(New Date(2024, 1, 15)))
     End Sub
 
+    <Fact>
+    Public Sub AFinancialAnalysisHasABalanceOnEachDateOfItsPeriodsAndACopyTakesThemAlong()
+        Dim ds As New FinanalizDS()
+        Dim analysis = BO.FA.FinanalizBO.NewFinanalizRow(ds)
+        analysis.manproc_id = _manProcId
+        analysis.name = "Финанализ №1"
+        analysis.active = True
+        ds.Finanaliz.AddFinanalizRow(analysis)
+        Dim id = BO.FA.FinanalizBO.Create(ds, New ArrayList From {New Date(2023, 1, 1), New Date(2023, 7, 1), New Date(2024, 1, 1)}, False)
+
+        Dim data = BO.FA.FinanalizDataBO.GetList(id)
+        Assert.Equal({New Date(2023, 1, 1), New Date(2023, 7, 1), New Date(2024, 1, 1)}, data.FinanalizDataNb.Select(Function(r) r.date_pick))
+        data.FinanalizDataNb(0).b1600 = 100
+        data.FinanalizDataNb(2).b1600 = 300
+        BO.FA.FinanalizDataBO.InterpolateRowData(data, 1)
+        BO.FA.FinanalizDataBO.Update(data)
+        Assert.Equal(199.18, BO.FA.FinanalizDataBO.GetList(id).FinanalizDataNb(1).b1600)
+        Assert.Equal(300.0, BO.FA.FinanalizDataBO.GetLast(_manProcId).FinanalizDataNb.Single().b1600)
+
+        Dim copy = BO.FA.FinanalizBO.Clone(id, "Копия", Guid.NewGuid())
+        Assert.Equal(3, BO.FA.FinanalizDataBO.GetList(copy).FinanalizDataNb.Count)
+        Assert.Equal(2L, BO.FA.FinanalizBO.GetCount(id))
+        Assert.Equal({id}, BO.FA.FinanalizBO.GetList(_manProcId).Finanaliz.Where(Function(f) f.active).Select(Function(f) f.finanaliz_id))
+    End Sub
+
     ''' <summary>A clock that stands at one moment.</summary>
     Private Class SimpleTimeProviderAt
         Implements ITimeProvider
