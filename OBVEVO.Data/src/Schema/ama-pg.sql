@@ -1672,3 +1672,9 @@ ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS casenumber text;
 -- Whose message list a message stands in, and the messages the user deleted.
 ALTER TABLE Messages ADD COLUMN IF NOT EXISTS user_id uuid;
 ALTER TABLE Messages ADD COLUMN IF NOT EXISTS is_deleted boolean;
+-- The EFRSB messages loaded for the debtors by their number and what the court decided
+-- (OBVEVO.Domain.Efrsb.FedresursMessageRecord; 026 reads message_guid and arbitral_decree_type).
+ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS message_id serial;
+ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS message_guid uuid;
+ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS arbitral_decree_type smallint;
+ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS decision_type text;

@@ -359,6 +359,26 @@ Public Class PartCTests
         Assert.Equal({id}, BO.FA.FinanalizBO.GetList(_manProcId).Finanaliz.Where(Function(f) f.active).Select(Function(f) f.finanaliz_id))
     End Sub
 
+    <Fact>
+    Public Sub AComingMeetingGivesItsUserOneMessageWhichIsReadAndDeleted()
+        Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES ('{0}', '{1}', '{2}', '{3}')",
+                              _manProcId, Guid.NewGuid(), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), Guid.NewGuid()))
+        Dim soon = NewMeeting(AssemblyType.Creditors, New Date(2024, 3, 5), False)
+        NewMeeting(AssemblyType.Creditors, New Date(2024, 4, 30), False)
+        Dim userId = Guid.NewGuid()
+        Dim procedures = ManagerProcedureBO.GetByManProcId(_manProcId)
+
+        MessageBO.CheckNewAssembly(procedures, New DeptorDS(), userId, 7, False, DB.g_Connection, New Date(2024, 3, 1))
+        MessageBO.CheckNewAssembly(procedures, New DeptorDS(), userId, 7, False, DB.g_Connection, New Date(2024, 3, 2))
+
+        Dim messages = MessageBO.GetAll(userId).Messages
+        Assert.Equal({soon}, messages.Select(Function(m) m.object_id))
+        MessageBO.SetReaded(messages.ToArray())
+        Assert.True(MessageBO.GetAll(userId).Messages.Single().is_readed)
+        MessageBO.SetDeletedMessageById(messages(0).message_id)
+        Assert.Empty(MessageBO.GetAll(userId).Messages)
+    End Sub
+
     ''' <summary>A clock that stands at one moment.</summary>
     Private Class SimpleTimeProviderAt
         Implements ITimeProvider
