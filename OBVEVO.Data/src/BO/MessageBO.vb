@@ -90,7 +90,7 @@ Namespace BO
         End Sub
 
         ''' <summary>The actions of the procedures' plans not yet done that are due within the next days.</summary>
-        Public Shared Sub CheckNewAction(ByVal procedures As ManagerProcedureDS, ByVal userId As Guid, ByVal days As Integer, ByVal perDay As Boolean, ByVal connection As IDbConnection, ByVal day As Date)
+        Public Shared Sub CheckNewAction(ByVal procedures As ManagerProcedureDS, ByVal userId As Guid, ByVal days As Integer, ByVal perDay As Boolean, ByVal connection As IDbConnection, Optional ByVal day As Date = Nothing)
             Dim d As Date = Today(day)
             For Each procedure As ManagerProcedureDS.ManagerProcedureRow In procedures.ManagerProcedure
                 For Each status As ActionStatusDS.ActionStatusRow In ActionStatusBO.GetByProcedure(procedure.manproc_id, connection).ActionStatus
