@@ -34,7 +34,7 @@ Partial Public Class DebtorForm
 
     Protected ReadOnly Property AMAState As WorkspaceState
         Get
-            Return DirectCast(AMABaseController.Instance, IAmaController).AMAState
+            Return DirectCast(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -93,14 +93,6 @@ Partial Public Class DebtorForm
     End Sub
 
 #End Region
-
-    <DllImport("user32", EntryPoint:="EnableMenuItem")>
-    Private Shared Function EnableMenuItem(ByVal menu As IntPtr, ByVal itemID As Integer, ByVal itemInfo As Integer) As Integer
-    End Function
-
-    <DllImport("user32", EntryPoint:="GetSystemMenu")>
-    Private Shared Function GetSystemMenu(ByVal hWnd As IntPtr, ByVal revert As Boolean) As IntPtr
-    End Function
 
 #Region "Private Methods"
 
@@ -426,11 +418,11 @@ Partial Public Class DebtorForm
 #End Region
 
     Private Sub SendStatistic203()
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(203, DMStatisticSections), Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(203, DMStatisticSections), Nothing)
     End Sub
 
     Private Sub SendStatistic310()
-        DirectCast(AMABaseController.Instance, IAmaController).DoSendStatisticToDatamart(CType(310, DMStatisticSections), Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(310, DMStatisticSections), Nothing)
     End Sub
 
     Private Sub ApplyAddressLabels()
