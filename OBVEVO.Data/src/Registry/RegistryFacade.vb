@@ -402,9 +402,10 @@ Public NotInheritable Class RegistryFacade
     End Sub
 
     ''' <summary>
-    ''' What was repaid on the claims of a queue part as of the date, pledges counted: a claim secured
-    ''' by a pledge counts the repayments of its pledge's proceeds; the comments of the last
-    ''' repayments are collected for the registry.
+    ''' What was repaid as of the date on the given claims of a queue part that are still in the
+    ''' registry then (not excluded by the date): the sum of their current repayment records, read
+    ''' for the part's code (CreditorClaimBO.ConvertClaimPart). The comment of each claim's last
+    ''' repayment is put into comments.
     ''' </summary>
     Public Shared Function TotalSumImpactOfPledge(ByVal args As RegistryTotalsArgs, ByVal queue As Byte, ByVal part As Byte, ByVal [date] As Date, ByVal claims As IEnumerable(Of CreditorClaimRow), ByVal comments As List(Of ManagerProcedureLastComment)) As Double
         Dim claimPart As Byte = CreditorClaimBO.ConvertClaimPart(queue, part)
