@@ -1601,10 +1601,10 @@ ALTER TABLE Logs ADD COLUMN document_id uuid;
 ALTER TABLE Logs ADD COLUMN file_path text;
 -- ===== BO part B: creditors' registry, contacts, debtors and their lists =====
 -- A debtor whose case is closed (DeptorBO.Close, DeptorBO.GetOpened).
-ALTER TABLE Deptor ADD COLUMN closed boolean NOT NULL DEFAULT false;
+ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS closed boolean NOT NULL DEFAULT false;
 -- A debtor's debt shown on the data mart for the bidding (DeptorDebtsBO.UpdateAtDMForBiddingByItemId).
-ALTER TABLE DeptorsDebt ADD COLUMN at_dm_for_bidding boolean NOT NULL DEFAULT false;
+ALTER TABLE DeptorsDebt ADD COLUMN IF NOT EXISTS at_dm_for_bidding boolean NOT NULL DEFAULT false;
 -- The key of a debtor's property row (DeptorsPropertyBO.GetByID/Delete).
-ALTER TABLE DeptorsProperty ADD COLUMN ID uuid PRIMARY KEY;
+ALTER TABLE DeptorsProperty ADD COLUMN IF NOT EXISTS ID uuid PRIMARY KEY;
 -- A worker's SNILS (032's WorkerDAO writes it beside WorkerBO's rows).
-ALTER TABLE Worker ADD COLUMN snils text;
+ALTER TABLE Worker ADD COLUMN IF NOT EXISTS snils text;
