@@ -1617,6 +1617,9 @@ ALTER TABLE Commitment ADD COLUMN IF NOT EXISTS name varchar(255);
 ALTER TABLE AccountTransaction ADD COLUMN IF NOT EXISTS manproc_id uuid;
 
 -- Creditors' representatives at meetings.
+-- AssemblyRepresentative stands above: its further columns.
+ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS debtor_id uuid;
+ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS creditor_contact_id uuid;
 
 -- ===== Estate: item groups and items (personal property of a debtor-citizen: is_personal rows) =====
 
@@ -1656,8 +1659,7 @@ ALTER TABLE Logs ADD COLUMN record_id uuid;
 ALTER TABLE Logs ADD COLUMN document_id uuid;
 ALTER TABLE Logs ADD COLUMN file_path text;
 
--- ===== BO part C: correspondence, accounts, budgets ============================================
--- Agreements, orders and other documents are MailOther rows (document_type 3, 4, 5:
+-- ===== BO part C: correspondence, accounts, budgets =====================================-- Agreements, orders and other documents are MailOther rows (document_type 3, 4, 5:
 -- DBCommon.MailTypeEnum); the MailAgreement and MailOrder DataSets read them from there.
 ALTER TABLE MailOther ADD COLUMN IF NOT EXISTS has_pinned_file boolean;
 -- Who made a register of outgoing mail (AccessInspector.SetRowAuthor).
@@ -1768,13 +1770,12 @@ CREATE TABLE PacketRequestSettings (
 -- IIf(condition, a, b) of the Access dialect, as the packet-request debtor query (PacketRequestDAO) writes it.
 CREATE FUNCTION iif(condition boolean, if_true anyelement, if_false anyelement) RETURNS anyelement
     LANGUAGE sql IMMUTABLE AS $$ SELECT CASE WHEN condition THEN if_true ELSE if_false END $$;
-
 -- ===== BO part B: creditors' registry, contacts, debtors and their lists =====
 -- A debtor whose case is closed (DeptorBO.Close, DeptorBO.GetOpened).
-ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS closed boolean NOT NULL DEFAULT false;
+ALTER TABLE Deptor ADD COLUMN closed boolean NOT NULL DEFAULT false;
 -- A debtor's debt shown on the data mart for the bidding (DeptorDebtsBO.UpdateAtDMForBiddingByItemId).
-ALTER TABLE DeptorsDebt ADD COLUMN IF NOT EXISTS at_dm_for_bidding boolean NOT NULL DEFAULT false;
+ALTER TABLE DeptorsDebt ADD COLUMN at_dm_for_bidding boolean NOT NULL DEFAULT false;
 -- The key of a debtor's property row (DeptorsPropertyBO.GetByID/Delete).
-ALTER TABLE DeptorsProperty ADD COLUMN IF NOT EXISTS ID uuid PRIMARY KEY;
+ALTER TABLE DeptorsProperty ADD COLUMN ID uuid PRIMARY KEY;
 -- A worker's SNILS (032's WorkerDAO writes it beside WorkerBO's rows).
-ALTER TABLE Worker ADD COLUMN IF NOT EXISTS snils text;
+ALTER TABLE Worker ADD COLUMN snils text;
