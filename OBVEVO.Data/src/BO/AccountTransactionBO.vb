@@ -155,12 +155,6 @@ Namespace BO
             Return Read(Function(a, t) a.FillByManProcIdWhere(t, manProcId, "T.transaction_type <> @p1 AND T.cur_claim_id IS NOT NULL", Initial))
         End Function
 
-        ''' <summary>Per operation that paid a claim (CreditorClaimHistory.outcome_id), whether it is confirmed.</summary>
-        Public Shared Function GetIdsAndOutcomeIsConfirmedByManprocIdAndHistories(ByVal manProcId As Guid) As Dictionary(Of Guid, Boolean)
-            Dim ds As AccountDS = Read(Function(a, t) a.FillByManProcIdWhere(t, manProcId, "T.transaction_id IN (SELECT H.outcome_id FROM CreditorClaimHistory AS H)"))
-            Return ds.AccountTransaction.ToDictionary(Function(r) r.transaction_id, Function(r) Not r.Isoutcome_is_confirmedNull() AndAlso r.outcome_is_confirmed)
-        End Function
-
         Public Shared Sub UpdateHasPinnedFile(ByVal transactionId As Guid, ByVal hasPinnedFile As Boolean, Optional ByVal transaction As IDbTransaction = Nothing)
             Adapter(transaction).UpdateColumn("transaction_id", transactionId, "has_pinned_file", hasPinnedFile)
         End Sub

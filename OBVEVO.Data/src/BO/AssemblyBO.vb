@@ -255,9 +255,15 @@ Namespace BO
         ''' the registry queues 1-3 that are included, not archived and not kept from the vote.
         ''' </summary>
         Public Shared Function GetReprSumma(ByVal manProcId As Guid, ByVal assemblyId As Guid, ByVal contactId As Guid) As Decimal
-            Dim sum As Object = New BOQuery().Value("SELECT SUM(claim_sum) FROM CreditorClaim WHERE manproc_id = @p0 AND contact_id = @p1 AND queue BETWEEN 1 AND 3" &
-                " AND is_archive IS NOT TRUE AND include IS NOT FALSE AND canvote IS NOT FALSE", manProcId, contactId)
-            Return If(sum Is Nothing, 0D, Convert.ToDecimal(sum))
+            Return VotingSum(manProcId, contactId)
+        End Function
+
+        ''' <summary>The voting claims (see GetReprSumma) of the procedure's creditor, of all its creditors for Nothing.</summary>
+        Friend Shared Function VotingSum(ByVal manProcId As Guid, ByVal contactId As Guid?) As Decimal
+            Dim sum As Object = New BOQuery().Value("SELECT SUM(CC.claim_sum) FROM CreditorClaim AS CC INNER JOIN CreditorRegistry AS CR ON CR.registry_id = CC.registry_id" &
+                " WHERE CR.manproc_id = @p0 AND (@p1 OR CR.contact_id = @p2) AND CR.queue BETWEEN 1 AND 3" &
+                " AND CC.is_archive IS NOT TRUE AND CC.include IS NOT FALSE AND CC.canvote IS NOT FALSE", manProcId, Not contactId.HasValue, If(contactId, Guid.Empty))
+            Return If(sum Is Nothing OrElse TypeOf sum Is DBNull, 0D, Convert.ToDecimal(sum))
         End Function
 
     End Class

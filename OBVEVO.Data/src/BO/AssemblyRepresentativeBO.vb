@@ -82,9 +82,20 @@ Namespace BO
             Dim result As New ContactDS()
             Call New BOQuery().Fill(result.Contact, "SELECT C.* FROM Contact AS C WHERE C.contact_id IN (SELECT CR.contact_id FROM CreditorRegistry AS CR" &
                 " WHERE CR.manproc_id = @p0 AND (@p1 = 0 OR CR.queue = @p1))" &
-                " AND (@p2 = FALSE OR EXISTS (SELECT 1 FROM CreditorClaim AS CC WHERE CC.manproc_id = @p0 AND CC.contact_id = C.contact_id AND CC.is_archive IS NOT TRUE AND CC.claim_sum > 0))" &
+                " AND (@p2 = FALSE OR EXISTS (SELECT 1 FROM CreditorClaim AS CC INNER JOIN CreditorRegistry AS CR2 ON CR2.registry_id = CC.registry_id" &
+                " WHERE CR2.manproc_id = @p0 AND CR2.contact_id = C.contact_id AND CC.is_archive IS NOT TRUE AND CC.claim_sum > 0))" &
                 " ORDER BY C.lastname", manProcId, CInt(queue), withClaimSum)
             Return result
+        End Function
+
+        ''' <summary>
+        ''' The share (a fraction, 0 without votes) the creditor's voting claims have among the voting
+        ''' claims of the procedure's registry (AssemblyBO.GetReprSumma over all creditors).
+        ''' </summary>
+        Public Shared Function GetReprPercent(ByVal totalsArgs As RegistryTotalsArgs, ByVal assemblyId As Guid, ByVal contactId As Guid) As Decimal
+            Dim total As Decimal = AssemblyBO.VotingSum(totalsArgs.ManProcId, Nothing)
+            If total = 0 Then Return 0D
+            Return AssemblyBO.GetReprSumma(totalsArgs.ManProcId, assemblyId, contactId) / total
         End Function
 
     End Class

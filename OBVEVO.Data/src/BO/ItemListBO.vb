@@ -140,7 +140,7 @@ Namespace BO
         Public Shared Function GetItemsClaimList(ByVal manProcId As Guid) As Dictionary(Of Guid, String)
             Dim table As New DataTable()
             Call New BOQuery().Fill(table, "SELECT LC.item_id, COALESCE(CR.name, '') AS pawnholder FROM ItemListCreditorClaim AS LC INNER JOIN CreditorClaim AS CC ON CC.claim_id = LC.claim_id" &
-                " LEFT JOIN CreditorRegistry AS CR ON CR.registry_id = CC.registry_id WHERE CC.manproc_id = @p0", manProcId)
+                " LEFT JOIN CreditorRegistry AS CR ON CR.registry_id = CC.registry_id WHERE CC.manproc_id = @p0 OR CR.manproc_id = @p0", manProcId)
             Dim result As New Dictionary(Of Guid, String)
             For Each row As DataRow In table.Rows
                 result(DirectCast(row("item_id"), Guid)) = CStr(row("pawnholder"))

@@ -233,6 +233,29 @@ Public Class PartCTests
         Assert.Equal(Guid.Empty, AssemblyBO.GetCurrentAssemblyID(_manProcId, AssemblyType.Committee))
     End Sub
 
+    Private Shared Sub AddClaim(manProcId As Guid, contactId As Guid, queue As Integer, sum As Decimal, Optional canVote As Boolean = True)
+        Dim registryId = Guid.NewGuid()
+        Execute(String.Format("INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, queue, part) VALUES ('{0}', '{1}', '{2}', {3}, 1)", registryId, manProcId, contactId, queue))
+        Execute(String.Format(Globalization.CultureInfo.InvariantCulture, "INSERT INTO CreditorClaim (claim_id, registry_id, claim_sum, canvote) VALUES ('{0}', '{1}', {2}, {3})", Guid.NewGuid(), registryId, sum, canVote))
+    End Sub
+
+    <Fact>
+    Public Sub ACreditorVotesWithItsShareOfTheRegistrysVotingClaims()
+        Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES ('{0}', '{1}', '{2}', '{3}')", _manProcId, Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid()))
+        Dim bank = Guid.NewGuid(), supplier = Guid.NewGuid(), assemblyId = Guid.NewGuid()
+        AddClaim(_manProcId, bank, 3, 750D)
+        AddClaim(_manProcId, supplier, 3, 200D)
+        AddClaim(_manProcId, supplier, 3, 1000D, canVote:=False)
+        AddClaim(_manProcId, supplier, 4, 500D)
+        AddClaim(_manProcId, supplier, 2, 50D)
+        AddClaim(Guid.NewGuid(), supplier, 3, 9000D)
+
+        Assert.Equal(250D, AssemblyBO.GetReprSumma(_manProcId, assemblyId, supplier))
+        Dim args As New RegistryTotalsArgs(_manProcId, Nothing)
+        Assert.Equal(0.25D, AssemblyRepresentativeBO.GetReprPercent(args, assemblyId, supplier))
+        Assert.Equal(0D, AssemblyRepresentativeBO.GetReprPercent(New RegistryTotalsArgs(Guid.NewGuid(), Nothing), assemblyId, supplier))
+    End Sub
+
     <Fact>
     Public Sub AnAgendaQuestionGoesOnTheBallotDocumentOfItsKind()
         Dim userBallot = Guid.NewGuid()
