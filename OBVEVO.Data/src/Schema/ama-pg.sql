@@ -1617,6 +1617,9 @@ ALTER TABLE Commitment ADD COLUMN IF NOT EXISTS name varchar(255);
 ALTER TABLE AccountTransaction ADD COLUMN IF NOT EXISTS manproc_id uuid;
 
 -- Creditors' representatives at meetings.
+-- AssemblyRepresentative stands above: its further columns.
+ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS debtor_id uuid;
+ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS creditor_contact_id uuid;
 
 -- ===== Estate: item groups and items (personal property of a debtor-citizen: is_personal rows) =====
 
@@ -1656,6 +1659,85 @@ ALTER TABLE Logs ADD COLUMN record_id uuid;
 ALTER TABLE Logs ADD COLUMN document_id uuid;
 ALTER TABLE Logs ADD COLUMN file_path text;
 
+-- ===== BO part C: correspondence, accounts, budgets =====================================-- Agreements, orders and other documents are MailOther rows (document_type 3, 4, 5:
+-- DBCommon.MailTypeEnum); the MailAgreement and MailOrder DataSets read them from there.
+ALTER TABLE MailOther ADD COLUMN IF NOT EXISTS has_pinned_file boolean;
+-- Who made a register of outgoing mail (AccessInspector.SetRowAuthor).
+ALTER TABLE MailRegistry ADD COLUMN IF NOT EXISTS author uuid;
+-- The identity document a new person gets (AccountCategoryBO.PassportID; category_type P).
+INSERT INTO AccountCategory (category_id, category_name, category_type) VALUES
+    ('a0000001-0000-0000-0000-000000000000', 'Паспорт гражданина Российской Федерации', 'P');
+-- A procedure's budget, the ids of its lines and of the kinds of lines.
+ALTER TABLE Budget ADD COLUMN IF NOT EXISTS manproc_id uuid;
+ALTER TABLE BudgetItem ADD COLUMN IF NOT EXISTS budgetitem_id uuid PRIMARY KEY;
+ALTER TABLE BudgetItemType ADD COLUMN IF NOT EXISTS itemtype_id uuid PRIMARY KEY;
+
+-- ===== BO part C: meetings, documents, court acts =============================================
+-- The groups of documents by their id (10, 13 creditors' meetings, 14, 15 meetings on
+-- buildings, 16 workers', 17 committee; "Бланки" and "Шапки" hold blanks and headers).
+ALTER TABLE DocumentGroup ADD COLUMN IF NOT EXISTS documentgroup_id uuid PRIMARY KEY;
+-- Templates taken out of the lists, and the system template a user's one was made from.
+ALTER TABLE Document ADD COLUMN IF NOT EXISTS excluded boolean;
+ALTER TABLE Document ADD COLUMN IF NOT EXISTS ref_document_id uuid;
+-- A generated document keeps its file's bytes (compressed when zipped_data) and the content of
+-- the generation it came from.
+ALTER TABLE DocumentArchive ALTER COLUMN document TYPE bytea USING NULL;
+ALTER TABLE DocumentArchive ALTER COLUMN zipped_data TYPE boolean USING NULL;
+ALTER TABLE DocumentArchive ALTER COLUMN last_updated TYPE timestamp USING NULL;
+ALTER TABLE DocumentArchive ADD COLUMN IF NOT EXISTS generation_data bytea;
+-- The parameters of a document template (the parameters themselves stand in Params).
+CREATE TABLE DocumentParams (
+    document_id uuid NOT NULL,
+    param_id uuid NOT NULL,
+    parent_id uuid,
+    parent_action_id uuid,
+    PRIMARY KEY (document_id, param_id)
+);
+-- The values the parameters took in the documents generated in a procedure's actions.
+CREATE TABLE DocumentParamValues (
+    value_id uuid PRIMARY KEY,
+    manproc_id uuid,
+    action_id uuid,
+    document_id uuid,
+    param_id uuid,
+    param_value text,
+    generation_date timestamp
+);
+-- What the court acts tell (GARTARO.Domain.CourtDocInfo).
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS name text;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS publish_date timestamp;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS include_type integer;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS case_number text;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS in_file_storage boolean;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS casebook_doc_id uuid;
+ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS is_claims_saved boolean;
+
+-- ===== BO part C: plans, tasks, messages ========================================================
+-- The tasks of the planning calendar as GARTARO.Domain.Appointment holds them (columns as 032's
+-- ProcedurePlanningDao writes them; ref_id is the action or meeting a task stands for).
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS appointment_id uuid PRIMARY KEY;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS description text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS law_text text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS notes text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS debtor_name text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS ref_id uuid;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS priority integer;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS tag integer;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS updated_date timestamp;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS is_unread boolean;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS url text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS address text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS hearing_place text;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS casenumber text;
+-- Whose message list a message stands in, and the messages the user deleted.
+ALTER TABLE Messages ADD COLUMN IF NOT EXISTS user_id uuid;
+ALTER TABLE Messages ADD COLUMN IF NOT EXISTS is_deleted boolean;
+-- The EFRSB messages loaded for the debtors by their number and what the court decided
+-- (OBVEVO.Domain.Efrsb.FedresursMessageRecord; 026 reads message_guid and arbitral_decree_type).
+ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS message_id serial;
+ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS message_guid uuid;
+ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS arbitral_decree_type smallint;
+ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS decision_type text;
 -- ===== Creditors' statements of current claims (GARTARO.CreditorRegistry ACAPStatementDAO) ===
 -- review_sent holds ReviewSentStatuses; the EFRSB notice of a statement is an EfrsbDemand row (item_id).
 CREATE TABLE acap_statement (
@@ -1763,7 +1845,6 @@ CREATE TABLE PacketRequestSettings (
 -- IIf(condition, a, b) of the Access dialect, as the packet-request debtor query (PacketRequestDAO) writes it.
 CREATE FUNCTION iif(condition boolean, if_true anyelement, if_false anyelement) RETURNS anyelement
     LANGUAGE sql IMMUTABLE AS $$ SELECT CASE WHEN condition THEN if_true ELSE if_false END $$;
-
 -- ===== BO part B: creditors' registry, contacts, debtors and their lists =====
 -- A debtor whose case is closed (DeptorBO.Close, DeptorBO.GetOpened).
 -- A debtor's debt shown on the data mart for the bidding (DeptorDebtsBO.UpdateAtDMForBiddingByItemId).
