@@ -1617,9 +1617,6 @@ ALTER TABLE Commitment ADD COLUMN IF NOT EXISTS name varchar(255);
 ALTER TABLE AccountTransaction ADD COLUMN IF NOT EXISTS manproc_id uuid;
 
 -- Creditors' representatives at meetings.
--- AssemblyRepresentative stands above: its further columns.
-ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS debtor_id uuid;
-ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS creditor_contact_id uuid;
 
 -- ===== Estate: item groups and items (personal property of a debtor-citizen: is_personal rows) =====
 
@@ -1715,7 +1712,7 @@ ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS is_claims_saved boolean;
 -- ===== BO part C: plans, tasks, messages ========================================================
 -- The tasks of the planning calendar as GARTARO.Domain.Appointment holds them (columns as 032's
 -- ProcedurePlanningDao writes them; ref_id is the action or meeting a task stands for).
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS appointment_id uuid PRIMARY KEY;
+ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS appointment_id uuid PRIMARY KEY DEFAULT gen_random_uuid();
 ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS description text;
 ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS law_text text;
 ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS notes text;
