@@ -453,7 +453,7 @@ Namespace BO
         End Function
 
         ''' <summary>The title of the manager in a procedure of the type ("конкурсный управляющий" …).</summary>
-        Private Shared Function ManagerTitle(ByVal procedureId As Guid) As String
+        Friend Shared Function ManagerTitle(ByVal procedureId As Guid) As String
             Select Case DBCommon.GetProcedureType(procedureId)
                 Case DBCommon.ManagerProcedureType.Observation, DBCommon.ManagerProcedureType.ObservationNew
                     Return "временный управляющий"

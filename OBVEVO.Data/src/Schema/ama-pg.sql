@@ -265,11 +265,11 @@ CREATE TABLE Messages (
 CREATE TABLE Assembly (
     absent_params text,
     assembly_date timestamp,
-    assembly_doc_begin text,
-    assembly_doc_end text,
+    assembly_doc_begin timestamp,
+    assembly_doc_end timestamp,
     assembly_id uuid NOT NULL,
-    assembly_reg_begin text,
-    assembly_reg_end text,
+    assembly_reg_begin timestamp,
+    assembly_reg_end timestamp,
     author uuid,
     base_reestr_vote text,
     base_vote text,
@@ -1426,6 +1426,17 @@ CREATE TABLE ManagerProcedureTeam (
 );
 ALTER TABLE ProcedureList ADD COLUMN managertitle text;
 ALTER TABLE ProcedureList ADD COLUMN padezh_name text;
+-- The manager's title and the kind's name in the genitive for the system procedure kinds (texts of messages).
+UPDATE ProcedureList SET managertitle = 'временный управляющий', padezh_name = 'наблюдения' WHERE shortname = 'Н' AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'конкурсный управляющий', padezh_name = 'конкурсного производства' WHERE shortname IN ('КП', 'ОД') AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'внешний управляющий', padezh_name = 'внешнего управления' WHERE shortname = 'ВУ' AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'финансовый управляющий', padezh_name = 'реструктуризации долгов' WHERE shortname = 'РД' AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'финансовый управляющий', padezh_name = 'реализации имущества' WHERE shortname IN ('РИ', 'УД') AND NOT custom;
+-- Stored declensions of names (GARTARO.NameDeclension.Data), JSON of DeclensionFIOInfo by Deptor/Manager.declension_id.
+CREATE TABLE NameDeclension (
+    declension_id uuid PRIMARY KEY,
+    json text
+);
 CREATE TABLE Suggestion (
     custom boolean,
     id_suggestion uuid PRIMARY KEY,

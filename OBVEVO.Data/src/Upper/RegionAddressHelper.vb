@@ -4,7 +4,7 @@
 ''' is matched without the words that only say what kind of subject it is ("Республика",
 ''' "область", "г." …), so "Московская обл." and "Московская область" both give 50.
 ''' </summary>
-Public NotInheritable Class RegionAddressHelper
+Partial Public NotInheritable Class RegionAddressHelper
 
     Private Shared ReadOnly s_regions As String(,) = {
         {"01", "Республика Адыгея"}, {"02", "Республика Башкортостан"}, {"03", "Республика Бурятия"},

@@ -461,11 +461,11 @@ Partial Public Class AssemblyDS
         Public Overloads Function AddAssemblyRow( _
                     ByVal absent_params As String,  _
                     ByVal assembly_date As Date,  _
-                    ByVal assembly_doc_begin As String,  _
-                    ByVal assembly_doc_end As String,  _
+                    ByVal assembly_doc_begin As Date,  _
+                    ByVal assembly_doc_end As Date,  _
                     ByVal assembly_id As System.Guid,  _
-                    ByVal assembly_reg_begin As String,  _
-                    ByVal assembly_reg_end As String,  _
+                    ByVal assembly_reg_begin As Date,  _
+                    ByVal assembly_reg_end As Date,  _
                     ByVal author As System.Guid,  _
                     ByVal base_reestr_vote As String,  _
                     ByVal base_vote As String,  _
@@ -542,15 +542,15 @@ Partial Public Class AssemblyDS
             Me.Columns.Add(Me.columnabsent_params)
             Me.columnassembly_date = New System.Data.DataColumn("assembly_date", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnassembly_date)
-            Me.columnassembly_doc_begin = New System.Data.DataColumn("assembly_doc_begin", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnassembly_doc_begin = New System.Data.DataColumn("assembly_doc_begin", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnassembly_doc_begin)
-            Me.columnassembly_doc_end = New System.Data.DataColumn("assembly_doc_end", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnassembly_doc_end = New System.Data.DataColumn("assembly_doc_end", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnassembly_doc_end)
             Me.columnassembly_id = New System.Data.DataColumn("assembly_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnassembly_id)
-            Me.columnassembly_reg_begin = New System.Data.DataColumn("assembly_reg_begin", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnassembly_reg_begin = New System.Data.DataColumn("assembly_reg_begin", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnassembly_reg_begin)
-            Me.columnassembly_reg_end = New System.Data.DataColumn("assembly_reg_end", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnassembly_reg_end = New System.Data.DataColumn("assembly_reg_end", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnassembly_reg_end)
             Me.columnauthor = New System.Data.DataColumn("author", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnauthor)
@@ -682,10 +682,10 @@ Partial Public Class AssemblyDS
             End Set
         End Property
         
-        Public Property assembly_doc_begin() As String
+        Public Property assembly_doc_begin() As Date
             Get
                 Try 
-                    Return CType(Me(Me.tableAssembly.assembly_doc_beginColumn),String)
+                    Return CType(Me(Me.tableAssembly.assembly_doc_beginColumn),Date)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -695,10 +695,10 @@ Partial Public Class AssemblyDS
             End Set
         End Property
         
-        Public Property assembly_doc_end() As String
+        Public Property assembly_doc_end() As Date
             Get
                 Try 
-                    Return CType(Me(Me.tableAssembly.assembly_doc_endColumn),String)
+                    Return CType(Me(Me.tableAssembly.assembly_doc_endColumn),Date)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -721,10 +721,10 @@ Partial Public Class AssemblyDS
             End Set
         End Property
         
-        Public Property assembly_reg_begin() As String
+        Public Property assembly_reg_begin() As Date
             Get
                 Try 
-                    Return CType(Me(Me.tableAssembly.assembly_reg_beginColumn),String)
+                    Return CType(Me(Me.tableAssembly.assembly_reg_beginColumn),Date)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -734,10 +734,10 @@ Partial Public Class AssemblyDS
             End Set
         End Property
         
-        Public Property assembly_reg_end() As String
+        Public Property assembly_reg_end() As Date
             Get
                 Try 
-                    Return CType(Me(Me.tableAssembly.assembly_reg_endColumn),String)
+                    Return CType(Me(Me.tableAssembly.assembly_reg_endColumn),Date)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
