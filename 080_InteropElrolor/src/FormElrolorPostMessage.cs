@@ -112,7 +112,7 @@ namespace Interop.Elrolor
 			_webDriver.BrowserNavigating += webBrowser.Navigate;
 
 			_webDriver.InfoTextChanged += SetFormTitle;
-			_webDriver.ProcessScriptExecuting += SetFormTitle;
+			_webDriver.ProcessScriptExecuting += EvaluateJavaScriptAsync;
 
 			_webDriver.WebView = webBrowser;
 
@@ -223,7 +223,7 @@ namespace Interop.Elrolor
 			_webDriver.BrowserNavigating -= this.webBrowser.Navigate;
 
 			_webDriver.InfoTextChanged -= this.SetFormTitle;
-			_webDriver.ProcessScriptExecuting -= this.SetFormTitle;
+			_webDriver.ProcessScriptExecuting -= this.EvaluateJavaScriptAsync;
 		}
 
 		private const string BlankPageUrl = "about:blank";

@@ -311,6 +311,21 @@ namespace GARTARO.WebView2Adapter
         public event EventHandler<NavigationCompletedEventArgs> NavigationCompleted;
 
         /// <summary>
+        /// The address of the page changed (CoreWebView2.SourceChanged).
+        /// </summary>
+        public event Action SourceChanged;
+
+        /// <summary>
+        /// The browser is not initialized (or no longer is): no CoreWebView2 to run scripts in.
+        /// </summary>
+        public bool CoreWebView2IsNull => !CoreWebView2Available;
+
+        private void CoreWebView2_SourceChanged(object sender, CoreWebView2SourceChangedEventArgs e)
+        {
+            SourceChanged?.Invoke();
+        }
+
+        /// <summary>
         /// Произошло событие запроса новой вкладки в браузере
         /// </summary>
         public event EventHandler<NewWindowRequestedEventArgs> NewWindowRequested;
@@ -407,6 +422,22 @@ namespace GARTARO.WebView2Adapter
                 webViewBrowser.CoreWebView2.Navigate(url);
             else
                 _navigateToUrlWhenInit = url;
+        }
+
+        /// <summary>
+        /// Runs a script in the page as it is (CoreWebView2.ExecuteScriptAsync): the result as JSON.
+        /// </summary>
+        public Task<string> ExecuteScriptAsync(string script)
+        {
+            return webViewBrowser.CoreWebView2.ExecuteScriptAsync(script);
+        }
+
+        /// <summary>
+        /// Calls a DevTools protocol method with its parameters as JSON; the result as JSON.
+        /// </summary>
+        public Task<string> CallDevToolsProtocolMethodAsync(string methodName, string parametersAsJson)
+        {
+            return webViewBrowser.CoreWebView2.CallDevToolsProtocolMethodAsync(methodName, parametersAsJson);
         }
 
         /// <summary>
@@ -540,6 +571,7 @@ namespace GARTARO.WebView2Adapter
                     webViewBrowser.CoreWebView2.NavigationStarting += CoreWebView2_NavigationStarting;
                     webViewBrowser.CoreWebView2.NavigationCompleted += CoreWebView2_NavigationCompleted;
                     webViewBrowser.CoreWebView2.NewWindowRequested += CoreWebView2_NewWindowRequested;
+                    webViewBrowser.CoreWebView2.SourceChanged += CoreWebView2_SourceChanged;
 
                     // Only document requests are intercepted, so resources loaded by a page such
                     // as scripts and images do not reach CoreWebView2_WebResourceRequested.
@@ -591,6 +623,7 @@ namespace GARTARO.WebView2Adapter
             webViewBrowser.CoreWebView2.NavigationStarting += CoreWebView2_NavigationStarting;
             webViewBrowser.CoreWebView2.NavigationCompleted += CoreWebView2_NavigationCompleted;
             webViewBrowser.CoreWebView2.NewWindowRequested += CoreWebView2_NewWindowRequested;
+            webViewBrowser.CoreWebView2.SourceChanged += CoreWebView2_SourceChanged;
 
             webViewBrowser.CoreWebView2.AddWebResourceRequestedFilter("*", CoreWebView2WebResourceContext.Document);
             webViewBrowser.CoreWebView2.WebResourceRequested += CoreWebView2_WebResourceRequested;

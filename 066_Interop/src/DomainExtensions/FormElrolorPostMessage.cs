@@ -53,7 +53,7 @@ namespace DomainExtensions
 
 namespace Hashing
 {
-    internal class CreditorParty : ICreditor
+    internal class CreditorParty : Interop.Elrolor.Model.CreditorModel
     {
         [JsonProperty("lastname")]
         public string Lastname { get; set; }
@@ -88,6 +88,6 @@ namespace Declension.Helpers
         /// Serializes the runtime type, so a CreditorParty also emits lastname, firstname and
         /// middlename.
         /// </summary>
-        public static string ToJsonString(this ICreditor ci) => JsonConvert.SerializeObject(ci);
+        public static string ToJsonString(this Interop.Elrolor.Model.CreditorModel ci) => JsonConvert.SerializeObject(ci);
     }
 }

@@ -1,3 +1,4 @@
+using GARTARO.NameDeclension.Core;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -407,7 +408,7 @@ namespace Interop.Elrolor.Controller
         /// <returns>Строка с модели кредитора</returns>
         public static string GetCreditorModel(ContactDS.ContactRow contactRow)
         {
-            return CreditorModelSerializer.SerializeToJson(new CreditorModel(contactRow));
+            return Declension.Helpers.CreditorModelSerializer.ToJsonString(new CreditorModel(contactRow));
         }
 
         #endregion
@@ -675,7 +676,7 @@ namespace Interop.Elrolor.Controller
                 return string.Empty;
             }
             // The name is declined into the genitive case, as the summary requires.
-            return StringUtils.GetTextToPadezh(contactRow.lastname, Padezh.Genitive);
+            return DeclensionUtils.GetTextToPadezh(contactRow.lastname, Padezh.Genitive);
         }
 
         /// <summary>

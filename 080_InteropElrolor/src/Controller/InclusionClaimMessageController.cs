@@ -8,7 +8,6 @@ using OBVEVO.Data.DAO;
 using OBVEVO.Domain.Declension;
 using OBVEVO.Domain.Efrsb;
 using CreditorSelectForEfsrb = OBVEVO.Domain.Efrsb.CreditorSelectForEfsrb;
-using OBVEVO.Subsidiary.Data;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -254,7 +253,7 @@ namespace Interop.Elrolor.Controller
             {
                 return string.Empty;
             }
-            return StringUtils.GetTextToPadezh(contactRow.lastname, Padezh.Accusative);
+            return DeclensionUtils.GetTextToPadezh(contactRow.lastname, Padezh.Accusative);
         }
 
         private static string GetVerdictNumber(ManagerProcedureDS.ManagerProcedureRow manProcRow)
@@ -481,7 +480,7 @@ namespace Interop.Elrolor.Controller
                                                                           claim.ContactRow.IslastnameNull() ? string.Empty : claim.ContactRow.lastname);
                 // The last argument is the inverse of sex. It is passed on to the declension
                 // library as it stands.
-                fio = MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(fio, Padezh.Nominative, !claim.ContactRow.sex);
+                fio = GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(fio, Padezh.Nominative, !claim.ContactRow.sex);
             }
             else
             {
@@ -626,17 +625,17 @@ namespace Interop.Elrolor.Controller
         /// </summary>
         /// <param name="claims"></param>
         /// <returns></returns>
-        internal static IEnumerable<ClaimDetails> BuildCreditorRegistryItems(IEnumerable<CreditorClaimInfo> claims)
+        internal static IEnumerable<Declension.Helpers.DebtRecord> BuildCreditorRegistryItems(IEnumerable<CreditorClaimInfo> claims)
         {
             // This assumes claims is not empty. All groups share one creditor model built from the
             // first claim's contact.
-            var creditorModel = new CreditorPhysicalModel(claims.FirstOrDefault().ContactRow);
+            var creditorModel = new Hashing.CreditorParty(claims.FirstOrDefault().ContactRow);
             var groupedClaims = claims.GroupBy(x => x.Queue);
-            List<ClaimDetails> checkedCreditors = new List<ClaimDetails>();
+            List<Declension.Helpers.DebtRecord> checkedCreditors = new List<Declension.Helpers.DebtRecord>();
             var commitments = CommitmentBO.GetAll().Commitment;
             foreach (var cg in groupedClaims)
             {
-                ClaimDetails checkedCreditor = new ClaimDetails();
+                Declension.Helpers.DebtRecord checkedCreditor = new Declension.Helpers.DebtRecord();
                 // The date and the builder flag are taken from the first claim in each queue
                 // group.
                 var claim = cg.FirstOrDefault();

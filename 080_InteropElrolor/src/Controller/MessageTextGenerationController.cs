@@ -1,3 +1,4 @@
+using GARTARO.NameDeclension.Core;
 using App.Declension.Extensions;
 using Interop.Elrolor.Model;
 using Newtonsoft.Json;
@@ -177,7 +178,7 @@ namespace Interop.Elrolor.Controller
             // inserted unchanged and may not agree grammatically with "решением"/"определением".
             if (Settings.Instance.AUseMorpher)
             {
-                return StringUtils.GetTextToPadezh(courtName, Padezh.Accusative);
+                return DeclensionUtils.GetTextToPadezh(courtName, Padezh.Accusative);
             }
             else
 			{
@@ -258,7 +259,7 @@ namespace Interop.Elrolor.Controller
             // The final true argument is the only difference from the appointment call further
             // down, which passes false for the same helper.
             string foundationText = ManagerProcedureExtension.GetFoundationTextForEFRSB(
-                (DBCommon.DocumentOnInproductionProcedure)manProcRow.beginFoundation,
+                (DocumentOnInproductionProcedure)manProcRow.beginFoundation,
                 contactRow.IslastnameNull() ? HRULE12 : contactRow.lastname,
                 manProcRow.begin_foundation_court,
                 true);
@@ -377,7 +378,7 @@ namespace Interop.Elrolor.Controller
                 messageBuilder.Append(")");
                 // EndWithDot is used because the procedure text can come from
                 // GetDeceasedFoundation, which may or may not end with a full stop.
-                messageBuilder.AppendFormat(" {0}", StringExtensions.EndWithDot(procedureText));
+                messageBuilder.AppendFormat(" {0}", DeclensionExtensions.EnsureTrailingPeriod(procedureText));
             }
             else
             {
@@ -428,7 +429,7 @@ namespace Interop.Elrolor.Controller
             else
             {
                 string foundationText = ManagerProcedureExtension.GetFoundationTextForEFRSB(
-                    (DBCommon.DocumentOnInproductionProcedure)manProcRow.appointFoundation,
+                    (DocumentOnInproductionProcedure)manProcRow.appointFoundation,
                     contactRow.IslastnameNull() ? HRULE12 : contactRow.lastname,
                     manProcRow.appoint_foundation_court,
                     false);
@@ -764,7 +765,7 @@ namespace Interop.Elrolor.Controller
                     stringBuilder.AppendLine();
                     stringBuilder.Append("Реестр требований кредиторов подлежит закрытию " + registryCloseDate +
                         " (по истечении двух месяцев с даты опубликования сообщения об открытии конкурсного производства в отношении " +
-                        StringUtils.GetTextToPadezh(debtorRow.name, Padezh.Accusative) + " в газете «Коммерсантъ»). " + addressText);
+                        DeclensionUtils.GetTextToPadezh(debtorRow.name, Padezh.Accusative) + " в газете «Коммерсантъ»). " + addressText);
                     // For bankruptcy proceedings and external administration, the hearing line
                     // depends on the setting. Observation and restructuring always print their own
                     // hearing sentence.
@@ -832,7 +833,7 @@ namespace Interop.Elrolor.Controller
             // then receives null from FirstOrDefault.
             if (contactDs.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
+                determinationType = DeclensionUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
             }
 
             // The date of the court act is always left blank, to be filled in by hand.
@@ -941,7 +942,7 @@ namespace Interop.Elrolor.Controller
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
             if (contactDs.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
+                determinationType = DeclensionUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
                 courtAddress = StringUtils.Address(contactDs.Contact[0].post_index,
                                                    contactDs.Contact[0].region1,
                                                    contactDs.Contact[0].city,
@@ -988,7 +989,7 @@ namespace Interop.Elrolor.Controller
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
             if (contactDs.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
+                determinationType = DeclensionUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
             }
 
             StringBuilder stringBuilder = new StringBuilder();
@@ -1027,7 +1028,7 @@ namespace Interop.Elrolor.Controller
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
             if (contactDs.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
+                determinationType = DeclensionUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
             }
             string io = ManagerTitleController.GetIO(manProcRow, Padezh.Accusative, true, true);
             // When io is present it is put directly in front of the fixed words, so it must end
@@ -1078,7 +1079,7 @@ namespace Interop.Elrolor.Controller
             ContactDS contactDs = ContactBO.GetById(manProcRow.contact_id);
             if (contactDs.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
+                determinationType = DeclensionUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
             }
             DBCommon.ManagerProcedureType procedureId = DBCommon.GetProcedureType(manProcRow.procedure_id);
             List<DBCommon.ManagerProcedureType> exeptionProcedures = new List<DBCommon.ManagerProcedureType>
@@ -1089,7 +1090,7 @@ namespace Interop.Elrolor.Controller
 
             if (exeptionProcedures.Contains(procedureId) &&
                 procedureFinish != null &&
-                procedureFinish.ReleaseType == ReleaseType.NotReleaseForDebtor)
+                procedureFinish.ReleaseType == ReleaseType.NotAccepted)
             {
                 courtActName = CourtActDeterminationType(procedureFinish);
 
@@ -1136,7 +1137,7 @@ namespace Interop.Elrolor.Controller
                 !contact.IslastnameNull() &&
                 !string.IsNullOrEmpty(contact.lastname))
             {
-                determinationType = StringUtils.GetTextToPadezh(contact.lastname, Padezh.Accusative);
+                determinationType = DeclensionUtils.GetTextToPadezh(contact.lastname, Padezh.Accusative);
             }
 
             messageBuilder.AppendFormat("Определением {0} от __.__._____г.", determinationType);
@@ -1198,7 +1199,7 @@ namespace Interop.Elrolor.Controller
                     procedureType == DBCommon.ManagerProcedureType.DeceasedDebtor)
                 {
                     var sbfinalsMessageSB = new StringBuilder();
-                    if (procedureFinish.ReleaseType == ReleaseType.ReleaseForDebtor)
+                    if (procedureFinish.ReleaseType == ReleaseType.Accepted)
                     {
                         // A blank ReleaseText means a full release. Otherwise the text is appended
                         // after "за исключением", and no closing full stop is added.
@@ -1311,7 +1312,7 @@ namespace Interop.Elrolor.Controller
                                                        contactDs.Contact[0].region1,
                                                        contactDs.Contact[0].city,
                                                        contactDs.Contact[0].a_address);
-                    courtName = StringUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
+                    courtName = DeclensionUtils.GetTextToPadezh(contactDs.Contact[0].lastname, Padezh.Accusative);
                 }
 
                 messageBuilder.Append(courtName);
@@ -1446,7 +1447,7 @@ namespace Interop.Elrolor.Controller
                     var contact = contactDs.Contact[0];
                     if (!string.IsNullOrEmpty(contact.lastname))
                     {
-                        determinationType = StringUtils.GetTextToPadezh(contact.lastname, Padezh.Accusative);
+                        determinationType = DeclensionUtils.GetTextToPadezh(contact.lastname, Padezh.Accusative);
                     }
                 }
             }
@@ -1783,13 +1784,13 @@ namespace Interop.Elrolor.Controller
                 sb.AppendFormat("({0}, ", sbPersonalDetail);
                 // A decree (постановление) names the court from begin_foundation_court. Other acts
                 // use the declined contact name.
-                switch ((DBCommon.DocumentOnInproductionProcedure)manProcRow.beginFoundation)
+                switch ((DocumentOnInproductionProcedure)manProcRow.beginFoundation)
                 {
                     case OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition:
                         sb.AppendFormat("определением {0}", arbMan);
                         break;
                     case OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution:
-                        sb.AppendFormat("постановлением {0}", StringUtils.GetTextToPadezh(manProcRow.begin_foundation_court, Padezh.Accusative));
+                        sb.AppendFormat("постановлением {0}", DeclensionUtils.GetTextToPadezh(manProcRow.begin_foundation_court, Padezh.Accusative));
                         break;
                     default:
                         sb.AppendFormat("решением {0}", arbMan);
@@ -2146,7 +2147,7 @@ namespace Interop.Elrolor.Controller
             stringBuilder.Append(GetLongFoundation(efrsbMessageSettingsInfo, manProcRow, debtorRow, managerRow, true));
 
             string determinationType = ContactBO.GetById(manProcRow.contact_id).Contact[0].lastname;
-            string determinationTypeVin = StringUtils.GetTextToPadezh(determinationType, Padezh.Accusative);
+            string determinationTypeVin = DeclensionUtils.GetTextToPadezh(determinationType, Padezh.Accusative);
 
             foreach (SubsidiaryInfo subsidiaryDetails in subsidiaryList.Where(p => p.Результат == AttractResult))
             {
@@ -2203,7 +2204,7 @@ namespace Interop.Elrolor.Controller
             string managerName = ManagerTitleController.GetTitle(manProcRow, Padezh.Nominative, false, false, true);
 
             stringBuilder.Append(GetLongFoundation(efrsbMessageSettingsInfo, manProcRow, debtorRow, managerRow, true));
-            string determinationType = StringUtils.GetTextToPadezh(ContactBO.GetById(manProcRow.contact_id).Contact[0].lastname, Padezh.Accusative);
+            string determinationType = DeclensionUtils.GetTextToPadezh(ContactBO.GetById(manProcRow.contact_id).Contact[0].lastname, Padezh.Accusative);
 
             if (subsidiaryList.Any())
             {
@@ -2349,7 +2350,7 @@ namespace Interop.Elrolor.Controller
         private static string CourtActDeterminationType(ManagerProcedureFinishModel procedureFinish)
         {
             string determinationType = "определением";
-            if (procedureFinish != null && procedureFinish.CourtAct == CourtAct.Decree)
+            if (procedureFinish != null && procedureFinish.CourtAct == CourtAct.Resolution)
             {
                 determinationType = "постановлением";
             }
@@ -2401,11 +2402,11 @@ namespace Interop.Elrolor.Controller
             string determinationType = HRULE12;
             if (procedureFinish == null && contact.Contact.Count > 0)
             {
-                determinationType = StringUtils.GetTextToPadezh(contact.Contact[0].lastname, Padezh.Accusative);
+                determinationType = DeclensionUtils.GetTextToPadezh(contact.Contact[0].lastname, Padezh.Accusative);
             }
             else
             {
-                determinationType = StringUtils.GetTextToPadezh(procedureFinish.CourtName, Padezh.Accusative);
+                determinationType = DeclensionUtils.GetTextToPadezh(procedureFinish.CourtName, Padezh.Accusative);
             }
 
             return determinationType;

@@ -20,7 +20,7 @@ namespace Interop.Elrolor.Controller
 
             const int _width = 300;
 
-            using (var messageBox = new DeclensionExtensions.CheckBoxMessageBox(_messageText, _checkBoxText, _icon, _buttons, _width))
+            using (var messageBox = new MessageDialogs.CheckBoxMessageDialog(_messageText, _checkBoxText, _icon, _buttons, _width))
             {
                 messageBox.ShowDialog(owner);
 

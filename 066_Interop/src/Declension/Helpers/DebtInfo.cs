@@ -9,12 +9,12 @@ namespace Declension.Helpers
     /// <summary>
     /// Dates go out as dd.MM.yyyy and sums as comma-decimal strings through the converters.
     /// </summary>
-    internal class DebtInfo
+    public class DebtInfo
     {
         [JsonConverter(typeof(JsonConverters.DateJsonConverter))]
         public DateTime? ReceivingDate { get; set; }
 
-        public ICreditor Creditor { get; set; }
+        public Interop.Elrolor.Model.CreditorModel Creditor { get; set; }
 
         [JsonConverter(typeof(JsonConverters.DecimalJsonConverter))]
         public decimal DebtSum { get; set; }

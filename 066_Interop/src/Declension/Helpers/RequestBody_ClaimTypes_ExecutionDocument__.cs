@@ -13,7 +13,7 @@ namespace Declension.Helpers
         [JsonConverter(typeof(JsonConverters.DateJsonConverter))]
         public DateTime DateIn { get; set; }
 
-        public ICreditor Creditor { get; set; }
+        public Interop.Elrolor.Model.CreditorModel Creditor { get; set; }
 
         [JsonConverter(typeof(JsonConverters.DecimalJsonConverter))]
         public decimal PrincipalDebtSum { get; set; }
@@ -30,7 +30,7 @@ namespace Declension.Helpers
         /// instead.
         /// </summary>
         [JsonIgnore]
-        public CreditorQueue OrderOfExecutionType { get; set; }
+        public App.Declension.Extensions.CreditorQueue OrderOfExecutionType { get; set; }
 
         [JsonProperty("OrderOfExecutionText")]
         public string GetOrderOfExecutionTypeText => OrderOfExecutionType.GetEfrsbValue();
@@ -39,7 +39,7 @@ namespace Declension.Helpers
         /// Written only as its mapped text under SecurityCollateralText.
         /// </summary>
         [JsonIgnore]
-        public YesNoPartial SecurityCollateralType { get; set; }
+        public Answers.AnswerOption SecurityCollateralType { get; set; }
 
         [JsonProperty("SecurityCollateralText")]
         public string GetSecurityCollateralTypeText => SecurityCollateralType.GetEfrsbValue();

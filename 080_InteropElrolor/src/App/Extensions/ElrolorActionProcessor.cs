@@ -107,7 +107,7 @@ namespace App.Extensions
             // while the action is CheckScriptBeforeExecution. Matching is an exact comparison
             // against Uri.AbsoluteUri, so a differing trailing slash or query string will not
             // match.
-            if (targetUrl.AbsoluteUri == this.GetCheckActionUrl(action) && action.Status == ElrolorActionStatus.NonExecute)
+            if (targetUrl.AbsoluteUri == this.GetCheckActionUrl(action) && action.Status == ElrolorActionStatus.NonExecuted)
             {
                 // The status is advanced before navigating. When the process URL loads and
                 // dispatch re-enters, the second branch therefore matches instead of this one.
@@ -303,7 +303,7 @@ namespace App.Extensions
             // the form or advance the chain twice.
             if (action.Status != ElrolorActionStatus.ActionExecuted)
             {
-                List<ReceivingClaimMessageModel> receivingClaims = ParamHelper.GetReceivingClaims(currentModel);
+                List<global::Declension.Helpers.DebtInfo> receivingClaims = ParamHelper.GetReceivingClaims(currentModel);
 
                 await FillReceivingCreditorDemand.RunAllAsync(this.WebView, receivingClaims);
 

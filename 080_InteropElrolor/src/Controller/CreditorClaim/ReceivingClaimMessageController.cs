@@ -1,3 +1,4 @@
+using GARTARO.NameDeclension.Core;
 using Interop.Elrolor.Model;
 using Interop.Elrolor.Model.CreditorClaim;
 using System;
@@ -29,7 +30,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
             try
             {
 
-                var claimsDS = BO.CreditorClaimBO.GetAllClaimsByCreditorID(manProcId, claimRow._contact_id, null);
+                var claimsDS = OBVEVO.Data.BO.CreditorClaimBO.GetAllClaimsByCreditorID(manProcId, claimRow._contact_id, null);
                 var notMakerCreditors = new List<CreditorRegistryDS.CreditorClaimRow>();
                 IEnumerable<CreditorRegistryDS.CreditorClaimRow> allList;
 
@@ -241,7 +242,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
 
             var creditor = firstClaim.ContactRow;
             var isFLType = creditor.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person);
-            var creditorName = isFLType ? StringUtils.GetTextToPadezh(creditor.ContactFullName, Padezh.Genitive) : creditor.lastname;
+            var creditorName = isFLType ? DeclensionUtils.GetTextToPadezh(creditor.ContactFullName, Padezh.Genitive) : creditor.lastname;
 
             decimal sum=0;
             var sumStr = "____";
@@ -348,7 +349,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
             // Individuals are named by full name in the genitive case; others by short name,
             // falling back to lastname.
             var isFiz = (creditorContact?.type_id ?? Guid.Empty) == DBCommon.GetGuid(DBCommon.ContactType.Person);
-            var creditorInfo = isFiz ? StringUtils.GetTextToPadezh(creditorContact.ContactFullName, Padezh.Genitive) : GetDisplayName(creditorContact);
+            var creditorInfo = isFiz ? DeclensionUtils.GetTextToPadezh(creditorContact.ContactFullName, Padezh.Genitive) : GetDisplayName(creditorContact);
             var innOgrnCreditorInfo = GetInnOgrnText(creditorContact.IsinnNull()?string.Empty: creditorContact.inn, creditorContact.IsogrnNull() ? string.Empty : creditorContact.ogrn, isFiz);
 
             if (firstClaim.Queue == 100)
@@ -386,17 +387,17 @@ namespace Interop.Elrolor.Controller.CreditorClaim
         /// Produces one model for the whole sequence using the first claim's creditor and date;
         /// sums add up and distinct non-empty grounds are joined with ", " in first-seen order.
         /// </summary>
-        internal static IEnumerable<ReceivingClaimMessageModel> BuildMessageModels(IEnumerable<CreditorClaimInfo> claims)
+        internal static IEnumerable<Declension.Helpers.DebtInfo> BuildMessageModels(IEnumerable<CreditorClaimInfo> claims)
         {
-            var messageModels = new List<ReceivingClaimMessageModel>();
+            var messageModels = new List<Declension.Helpers.DebtInfo>();
             var firstClaim = claims.FirstOrDefault();
 
             var creditorsClaim = new List<string>();
 
-            var messageModel = new ReceivingClaimMessageModel
+            var messageModel = new Declension.Helpers.DebtInfo
             {
                 ReceivingDate = firstClaim.ReceivingDate,
-                Creditor = new CreditorPhysicalModel(firstClaim.ContactRow)
+                Creditor = new Hashing.CreditorParty(firstClaim.ContactRow)
             };
             foreach (var claim in claims)
             {
@@ -423,19 +424,19 @@ namespace Interop.Elrolor.Controller.CreditorClaim
         /// <summary>
         /// One model per dictionary entry, built by the same rules as BuildMessageModels.
         /// </summary>
-        internal static IEnumerable<ReceivingClaimMessageModel> BuildGroupedMessageModels(Dictionary<string, List<CreditorClaimInfo>> creditorClaims)
+        internal static IEnumerable<Declension.Helpers.DebtInfo> BuildGroupedMessageModels(Dictionary<string, List<CreditorClaimInfo>> creditorClaims)
         {
-            var messageModels = new List<ReceivingClaimMessageModel>();
+            var messageModels = new List<Declension.Helpers.DebtInfo>();
 
             foreach (var claims in creditorClaims.Values)
             {
                 var firstClaim = claims.FirstOrDefault();
                 var creditorsClaim = new List<string>(); 
 
-                var messageModel = new ReceivingClaimMessageModel
+                var messageModel = new Declension.Helpers.DebtInfo
                 {
                     ReceivingDate = firstClaim.ReceivingDate,
-                    Creditor = new CreditorPhysicalModel(firstClaim.ContactRow)
+                    Creditor = new Hashing.CreditorParty(firstClaim.ContactRow)
                 };
                 foreach (var claim in claims)
                 {

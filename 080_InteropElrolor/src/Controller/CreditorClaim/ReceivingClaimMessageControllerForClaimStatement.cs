@@ -1,3 +1,4 @@
+using GARTARO.NameDeclension.Core;
 using Interop.Elrolor.Controller.Common;
 using Interop.Elrolor.Model.CreditorClaim;
 using log4net;
@@ -109,7 +110,7 @@ namespace Interop.Elrolor.Controller.CreditorClaim
             // For a person, the full name is put into the genitive case. For other contact types,
             // lastname is inserted unchanged.
             var creditorSurnameGenetive = claimInfo.ContactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person)
-                    ? StringUtils.GetTextToPadezh(claimInfo.ContactRow.ContactFullName, Padezh.Genitive)
+                    ? DeclensionUtils.GetTextToPadezh(claimInfo.ContactRow.ContactFullName, Padezh.Genitive)
                     : claimInfo.ContactRow.lastname;
 
             string claimingPersonTitle = ManagerTitleController.GetTitle(manProcRow, Padezh.Nominative, false, true, true);

@@ -48,9 +48,9 @@ namespace Interop.Elrolor.Controller.MessageActions
         #endregion
 
         #region CreateReceivingClaimAcceptedMessages
-        public static List<ReceivingClaimMessageModel> GetReceivingClaims(ElrolorActionController controller)
+        public static List<Declension.Helpers.DebtInfo> GetReceivingClaims(ElrolorActionController controller)
         {
-            List<ReceivingClaimMessageModel> result = JsonConvert.DeserializeObject<List<ReceivingClaimMessageModel>>(controller.ParamsVault.GetDataByParamName("Claims"));
+            List<Declension.Helpers.DebtInfo> result = JsonConvert.DeserializeObject<List<Declension.Helpers.DebtInfo>>(controller.ParamsVault.GetDataByParamName("Claims"));
             return result;
         }
         #endregion

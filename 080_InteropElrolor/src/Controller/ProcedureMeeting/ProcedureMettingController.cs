@@ -1,3 +1,4 @@
+using GARTARO.NameDeclension.Core;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -116,10 +117,10 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                                                 // manager name parts leave no double spaces.
                                                 return string.Join(" ", new[] { typeInitiator, debtorName, manager.lastname, manager.firstname, manager.middlename }
                                                                                  .Where(y => !string.IsNullOrEmpty(y)));
-                                            case InitiatorType.CreditorsCommittee:
+                                            case InitiatorType.CommCreditors:
                                                 return "комитет кредиторов";
 
-                                            case InitiatorType.Person:
+                                            case InitiatorType.CreditorPerson:
                                                 var initiatorData = new List<string>();
 
                                                 // Each name part is added only when present. A
@@ -144,7 +145,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
                                             // The short organization name takes priority, and the
                                             // full name is used only when the short one is empty.
-                                            case InitiatorType.Organization:
+                                            case InitiatorType.CreditorCompany:
                                                 if (!string.IsNullOrEmpty(x.ShortName))
                                                 {
                                                     return x.ShortName;
@@ -224,10 +225,10 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
                                                 return string.Join(" ", new[] { title, debtorName, manager.lastname, manager.firstname, manager.middlename }
                                                                                  .Where(y => !string.IsNullOrEmpty(y)));
-                                            case InitiatorType.CreditorsCommittee:
+                                            case InitiatorType.CommCreditors:
                                                 return "комитет кредиторов";
 
-                                            case InitiatorType.Person:
+                                            case InitiatorType.CreditorPerson:
                                                 var initiatorData = new List<string>();
 
                                                 if (!string.IsNullOrEmpty(x.LastName))
@@ -247,7 +248,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
                                                 return string.Join(" ", initiatorData);
 
-                                            case InitiatorType.Organization:
+                                            case InitiatorType.CreditorCompany:
                                                 if (!string.IsNullOrEmpty(x.ShortName))
                                                 {
                                                     return x.ShortName;
@@ -549,7 +550,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                 ContactDS.ContactRow cRow = court.Contact[0];
 
                 // формируем основания назначения
-                string foundationText = EfrsbMessageTextHelper.GetFoundationText((DocumentOnInproductionProcedure) managerProc.beginFoundation,
+                string foundationText = ManagerProcedureExtension.GetFoundationTextForEFRSB((OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure) managerProc.beginFoundation,
                                                                                  cRow["lastname"].ToString(),
                                                                                  managerProc.begin_foundation_court, true);
 
@@ -578,7 +579,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         public static void GetManagerFoundation(ManagerProcedureRow managerProc, StringBuilder foundation)
         {
             ManagerProcedureRow row = managerProc;
-            if (EfrsbMessageTextHelper.IsGetManagerFondationMatchWithBeginFoundation(managerProc))
+            if (ManagerProcedureExtension.IsAppointFondationMatchWithBeginFoundation(managerProc))
             {
                 return;
             }
@@ -590,7 +591,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                 ContactDS.ContactRow cRow = court.Contact[0];
 
                 // формируем основания назначения
-                string foundationText = EfrsbMessageTextHelper.GetFoundationText((DocumentOnInproductionProcedure) managerProc.appointFoundation,
+                string foundationText = ManagerProcedureExtension.GetFoundationTextForEFRSB((OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure) managerProc.appointFoundation,
                                                                                  cRow["lastname"].ToString(),
                                                                                  managerProc.appoint_foundation_court, false);
 
@@ -686,7 +687,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         {
             // The settings decide optional blocks such as the next court hearing and the manager
             // contact lines.
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(managerProc);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(managerProc);
 
             StringBuilder message = new StringBuilder();
 
@@ -702,7 +703,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             }
             else
             {
-                shortDebtorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
+                shortDebtorName = DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
             }
 
             // The foundation paragraph comes first, separated from the notice body by one blank
@@ -782,7 +783,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// </summary>
         public static string GetMessageAgendaForAbsent2(ManagerProcedureRow managerProc, ManagerRow manager, DeptorRow deptor, AssemblyRow assemblyRow)
         {
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(managerProc);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(managerProc);
 
             Meeting meeting = GetMeeting(assemblyRow);
             AbsenteeMeetingResult absenteeMeetingResult = GetAbsent(assemblyRow);
@@ -868,7 +869,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// </summary>
         public static string GetMessageAgendaForAbsentJuradical2(ManagerProcedureRow manProcRow, ManagerRow manager, DeptorRow debtorRow, AssemblyRow assemblyRow)
         {
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(manProcRow);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(manProcRow);
 
             Meeting meeting = GetMeeting(assemblyRow);
             AbsenteeMeetingResult absenteeMeetingResult = GetAbsent(assemblyRow);
@@ -930,7 +931,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// <returns>Текст сообщения</returns>
         public static string GetMessageCredClaimResult2(ManagerProcedureRow managerProc, ManagerRow manager, DeptorRow deptor, AssemblyRow assemblyRow)
         {
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(managerProc);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(managerProc);
 
             Meeting meeting = GetMeeting(assemblyRow);
 
@@ -1201,7 +1202,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// </summary>
         public static string GetMessageCommAssembly(ManagerProcedureRow managerProc, ManagerRow manager, DeptorRow deptor, AssemblyRow assemblyRow)
         {
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(managerProc);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(managerProc);
 
             Meeting meeting = GetMeeting(assemblyRow);
 
@@ -1218,7 +1219,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             }
             else
             {
-                deptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
+                deptorName = DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
             }
 
             message.Append(MessageTextGenerationController.GetLongFoundation(messageSettings, managerProc, deptor, manager, true));
@@ -1288,7 +1289,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// </summary>
         public static string GetMessageCommAssemblyResult(ManagerProcedureRow managerProc, ManagerRow manager, DeptorRow deptor, AssemblyRow assemblyRow)
         {
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(managerProc);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(managerProc);
 
             Meeting meeting = GetMeeting(assemblyRow);
 
@@ -1351,7 +1352,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// </summary>
         public static string GetMessageWorkerAgendaForAbsent(ManagerProcedureRow managerProc, ManagerRow manager, DeptorRow deptor, AssemblyRow assemblyRow)
         {
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(managerProc);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(managerProc);
 
             Meeting meeting = GetMeeting(assemblyRow);
 
@@ -1367,7 +1368,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             // The heading always declines the stored debtor name. The citizen-specific name form
             // computed below is used only in the documents paragraph.
-            message.Append(Environment.NewLine + "Настоящим " + managerName + " уведомляет о проведении собрания работников, бывших работников " + OBVEVO.Common.StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition) + " в форме заочного голосования. Повестка дня собрания: " + Environment.NewLine);
+            message.Append(Environment.NewLine + "Настоящим " + managerName + " уведомляет о проведении собрания работников, бывших работников " + DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition) + " в форме заочного голосования. Повестка дня собрания: " + Environment.NewLine);
 
             if (procType.Equals(ManagerProcedureType.DebtRestructuring) || procType.Equals(ManagerProcedureType.PropertyRealization))
             {
@@ -1375,7 +1376,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             }
             else
             {
-                shortDeptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
+                shortDeptorName = DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
             }
 
             message.Append(GetAgendaText(meeting)
@@ -1405,7 +1406,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// </summary>
         public static string GetMessageWorkerAgenda(ManagerProcedureRow managerProc, ManagerRow manager, DeptorRow deptor, AssemblyRow assemblyRow)
         {
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(managerProc);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(managerProc);
 
             Meeting meeting = GetMeeting(assemblyRow);
 
@@ -1423,7 +1424,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             }
             else
             {
-                shortDeptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
+                shortDeptorName = DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
             }
 
             message.Append(MessageTextGenerationController.GetLongFoundation(messageSettings, managerProc, deptor, manager, true));
@@ -1471,7 +1472,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// </summary>
         public static string GetMessageWorkerAssemblyResult(ManagerProcedureRow managerProc, ManagerRow manager, DeptorRow deptor, AssemblyRow assemblyRow)
         {
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(managerProc);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(managerProc);
             Meeting meeting = GetMeeting(assemblyRow);
 
             StringBuilder message = new StringBuilder();
@@ -1701,7 +1702,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// </summary>
         public static String GetMessageBuilderAssemblyAgenda(ManagerProcedureRow managerProc, ManagerRow manager, DeptorRow deptor, AssemblyRow assemblyRow)
         {
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(managerProc);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(managerProc);
 
             Meeting meeting = GetMeeting(assemblyRow);
 
@@ -1716,7 +1717,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             }
             else
             {
-                shortDeptorName = StringUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
+                shortDeptorName = DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.PrepositionalNoPreposition);
             }
 
             String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, false, true);
@@ -1785,7 +1786,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
         /// </summary>
         public static String GetMessageBuilderAssemblyResult(ManagerProcedureRow managerProc, ManagerRow manager, DeptorRow deptor, AssemblyRow assemblyRow)
         {
-            var messageSettings = EfrsbSettingsProvider.GetMessageSettings(managerProc);
+            var messageSettings = Classifiers.MessageSettingsFactory.LoadFromProcedure(managerProc);
 
             Meeting meeting = GetMeeting(assemblyRow);
 

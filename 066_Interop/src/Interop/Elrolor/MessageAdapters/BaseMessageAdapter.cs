@@ -34,7 +34,7 @@ namespace Interop.Elrolor.MessageAdapters
             DebtorRow = debtorRow;
             ArbitralDecreeType = arbitralDecreeType;
             // When no settings are passed they are built from the procedure row.
-            EfrsbMessageSettingsInfo = efrsbMessageSettingsInfo ?? MessageSettingsFactory.GetEfrsbMessageSettingsInfo(manProcRow);
+            EfrsbMessageSettingsInfo = efrsbMessageSettingsInfo ?? MessageSettingsFactory.LoadFromProcedure(manProcRow);
         }
 
         public virtual string GetMessageText()

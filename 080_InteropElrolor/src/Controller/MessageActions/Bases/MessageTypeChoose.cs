@@ -15,7 +15,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Bases
     {
         private static readonly EfrsbFieldLocator _debtorField = EfrsbFieldLocator
             .ByLabelOrSelectors(
-                label: "Должник",
+                labelText: "Должник",
                 selectors: new[]
                 {
                 "input[_ngcontent-ng-c878296396]",
@@ -25,7 +25,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Bases
 
         private static readonly EfrsbFieldLocator _caseNumberField = EfrsbFieldLocator
             .ByLabelOrSelectors(
-                label: "Номер дела",
+                labelText: "Номер дела",
                 selectors: new[]
                 {
                 "input[_ngcontent-ng-c496029508]",
@@ -35,7 +35,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Bases
 
         private static readonly EfrsbFieldLocator _messageTypeField = EfrsbFieldLocator
             .ByLabelOrSelectors(
-                label: "Тип сообщения",
+                labelText: "Тип сообщения",
                 selectors: new[]
                 {
                 "input[_ngcontent-ng-c1797279698]",

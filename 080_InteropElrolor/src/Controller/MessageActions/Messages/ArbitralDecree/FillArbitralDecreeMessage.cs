@@ -423,7 +423,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Messages.ArbitralDecree
             if (!await EfrsbMessageCompositionHelper.FieldExistsAsync(webView, field))
                 return false;
 
-            var typed = await EfrsbMessageCompositionHelper.TypeTextAsync(webView, field, value, preserveValue: true);
+            var typed = await EfrsbMessageCompositionHelper.TypeTextAsync(webView, field, value, clearFirst: false);
             // Escape runs even when typing failed. It dismisses whatever the date input opened, so
             // that the next field's selector is not hidden behind it.
             await EfrsbMessageCompositionHelper.PressEscapeAsync(webView);
@@ -453,7 +453,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Messages.ArbitralDecree
             if (!string.IsNullOrWhiteSpace(current))
                 return true;
 
-            return await EfrsbMessageCompositionHelper.TypeTextAsync(webView, field, value, preserveValue: true);
+            return await EfrsbMessageCompositionHelper.TypeTextAsync(webView, field, value, clearFirst: false);
         }
     }
 }

@@ -487,7 +487,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Messages.CreateCreditorsMeet
             if (!await EfrsbMessageCompositionHelper.FieldExistsAsync(webView, locator))
                 return false;
 
-            bool filled = await EfrsbMessageCompositionHelper.TypeTextAsync(webView, locator, value, markFilled: true);
+            bool filled = await EfrsbMessageCompositionHelper.TypeTextAsync(webView, locator, value, clearFirst: true);
             // Escape is pressed after typing, whether or not typing succeeded. This closes the
             // date-picker popup, which could otherwise cover the next field.
             await EfrsbMessageCompositionHelper.PressEscapeAsync(webView);
@@ -508,7 +508,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Messages.CreateCreditorsMeet
                 return false;
 
             // The time picker does not get an Escape, unlike the date picker.
-            return await EfrsbMessageCompositionHelper.TypeTextAsync(webView, locator, value, markFilled: true);
+            return await EfrsbMessageCompositionHelper.TypeTextAsync(webView, locator, value, clearFirst: true);
         }
 
         /// <summary>
@@ -527,7 +527,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Messages.CreateCreditorsMeet
             if (!await EfrsbMessageCompositionHelper.FieldExistsAsync(webView, locator))
                 return false;
 
-            return await EfrsbMessageCompositionHelper.TypeTextAsync(webView, locator, text, markFilled: true);
+            return await EfrsbMessageCompositionHelper.TypeTextAsync(webView, locator, text, clearFirst: true);
         }
 
         private static string NormalizeSpaces(string value)

@@ -37,7 +37,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Messages.ReceivingCreditorDe
         /// </summary>
         public static async Task<EfrsbActionResult> AddAndFillSingleAsync(
             UCWebView2Container webView,
-            ReceivingClaimMessageModel claim)
+            Declension.Helpers.DebtInfo claim)
         {
             // A null claim is rejected before any click, so no empty block is added to the form.
             if (claim == null) return EfrsbActionResult.InvalidInput("Требование не задано");
@@ -68,7 +68,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Messages.ReceivingCreditorDe
         /// </summary>
         public static async Task<EfrsbActionResult> RunAllAsync(
             UCWebView2Container webView,
-            List<ReceivingClaimMessageModel> claimList)
+            List<Declension.Helpers.DebtInfo> claimList)
         {
             // Each claim is added and filled in turn. A failed claim does not stop the loop, so
             // every later claim is still attempted.
@@ -136,7 +136,7 @@ namespace Interop.Elrolor.Controller.MessageActions.Messages.ReceivingCreditorDe
         private static async Task<EfrsbActionResult> FillLastBlockAsync(
             UCWebView2Container webView,
             int blockIndex,
-            ReceivingClaimMessageModel claim)
+            Declension.Helpers.DebtInfo claim)
         {
             var skipped = new List<string>();
             int skippedCount = 0;
