@@ -66,6 +66,17 @@ Partial Module DBCommon
         ValuableProperty = 27
         <CodeAndDescription("IntellectualPropertyRights", "Исключительные права на результаты интеллектуальной деятельности и приравненные к ним средства индивидуализации"), EnumGuid("{0000001D-0000-0000-0000-000000000000}")>
         IntellectualPropertyRights = 28
+        ''' <summary>
+        ''' The groups of the manager's own work on the estate (verification of the property,
+        ''' claims, transactions contested in court), left out of the lists of groups the items are
+        ''' imported into; no system row stands for them in the schema.
+        ''' </summary>
+        <CodeAndDescription("mcVerification", "Проверка"), EnumGuid("{0000001E-0000-0000-0000-000000000000}")>
+        mcVerification = 29
+        <CodeAndDescription("mcPretensions", "Претензии"), EnumGuid("{0000001F-0000-0000-0000-000000000000}")>
+        mcPretensions = 30
+        <CodeAndDescription("mcTransactionsCourt", "Сделки, оспариваемые в суде"), EnumGuid("{00000020-0000-0000-0000-000000000000}")>
+        mcTransactionsCourt = 31
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>

@@ -81,9 +81,9 @@ namespace GALRIRIX.Economic.Objects.Import.Massa
             // groups given by GetGuid.
             string f_root = string.Format("parent_group_id Is Null And Not {0} And Not group_id='{1}' And Not group_id='{2}' And Not group_id='{3}'",
                 "group_id = '00000001-0000-0000-0000-000000000000'",
-                                                            DBCommon.GetGuid(DBCommon.SystemItemGroups.delivery_rows),
-                                                            DBCommon.GetGuid(DBCommon.SystemItemGroups.discounts_for_whole_document),
-                                                            DBCommon.GetGuid(DBCommon.SystemItemGroups.total_discount));
+                                                            DBCommon.GetGuid(DBCommon.SystemItemGroups.mcVerification),
+                                                            DBCommon.GetGuid(DBCommon.SystemItemGroups.mcPretensions),
+                                                            DBCommon.GetGuid(DBCommon.SystemItemGroups.mcTransactionsCourt));
             // Roots are sorted by kind, then report order, then id.
             foreach (DataRow dr1 in ds_group.ItemGroup.Select(f_root, "kind, report_order_by, group_id ASC"))
             {
