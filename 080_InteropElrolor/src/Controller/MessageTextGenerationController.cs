@@ -410,8 +410,8 @@ namespace Interop.Elrolor.Controller
             var messageBuilder = new StringBuilder();
 
             DBCommon.ManagerProcedureType procedureType = ManagerTitleController.GetProcedureType(manProcRow);
-            string appointedText = ManagerTitleController.GetTitle(manProcRow, Padezh.PrepositionalNoPreposition, true, false, true);
-            // The title is in the prepositional case ("конкурсным управляющим ... утвержден"). The
+            string appointedText = ManagerTitleController.GetTitle(manProcRow, Padezh.Ablative, true, false, true);
+            // The title is in the instrumental case ("конкурсным управляющим ... утвержден"). The
             // feminine ending "а" is added when the sex flag is false.
             appointedText += " утвержден";
             if (!managerRow.sex)

@@ -17,13 +17,13 @@ Namespace ManagerProcedure.Controllers
         ''' <summary>
         ''' "Решением Арбитражного суда …" for the act: its kind in the instrumental case and the
         ''' court in the genitive, the court that issued it (foundationCourt) when one is written,
-        ''' else the procedure's court (courtName). The text of the beginning of a procedure
-        ''' (isBegin) opens a sentence, the appointment's continues one.
+        ''' else the procedure's court (courtName); with a capital first letter when asked
+        ''' (the callers ask for it for the act that began the procedure).
         ''' </summary>
         Public Shared Function GetFoundationTextForEFRSB(ByVal act As DocumentOnInproductionProcedure, ByVal courtName As String,
-                                                         ByVal foundationCourt As String, ByVal isBegin As Boolean) As String
+                                                         ByVal foundationCourt As String, ByVal isFirstCharUpper As Boolean) As String
             Dim court As String = If(String.IsNullOrWhiteSpace(foundationCourt), courtName, foundationCourt).Trim()
-            Dim text As String = DeclensionUtils.GetTextToPadezh(act.GetText(isBegin), Padezh.Ablative)
+            Dim text As String = DeclensionUtils.GetTextToPadezh(act.GetText(isFirstCharUpper), Padezh.Ablative)
             If act = DocumentOnInproductionProcedure.Aforemention Then Return text & " судебным актом"
             Return If(court = String.Empty, text, text & " " & DeclensionUtils.GetTextToPadezh(court, Padezh.Genitive))
         End Function

@@ -1046,7 +1046,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, true, true);
             // The title form is switched by whether the manager foundation is empty, that is, when
             // the appointment matched the start decision.
-            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Dative, managerFoundation.Length == 0, false, true);
+            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Ablative, managerFoundation.Length == 0, false, true);
 
             // An empty suffix gives "утвержден" when manager.sex is true, and "а" gives
             // "утверждена" otherwise.
@@ -1569,7 +1569,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             String managerAddress2 = ManagerTitleController.GetTitle(managerProc, Padezh.Genitive, false, false, true);
             String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, true, true);
-            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Dative, managerFoundation.Length == 0, false, true);
+            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Ablative, managerFoundation.Length == 0, false, true);
             
             managerFoundation.AppendFormat("{0} утвержден{1} ", managerFIO2, (manager.sex ? string.Empty : "а"));
 
@@ -1832,7 +1832,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             String managerName = ManagerTitleController.GetTitle(managerProc, Padezh.Nominative, false, false, true);
             String managerAddress2 = ManagerTitleController.GetTitle(managerProc, Padezh.Genitive, false, false, true);
-            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Dative, managerFoundation.Length == 0, false, true);
+            String managerFIO2 = ManagerTitleController.GetTitle(managerProc, Padezh.Ablative, managerFoundation.Length == 0, false, true);
             
             managerFoundation.AppendFormat("{0} утвержден{1} ", managerFIO2, (manager.sex ? string.Empty : "а"));
 
