@@ -2,7 +2,7 @@ namespace Interop.Elrolor.Model
 {
     /// <summary>
     /// Members are declared out of numeric order, and each name carries its fixed number. Numbers
-    /// 2, 5 and 13-16 are not declared, so casting them yields unnamed values.
+    /// 13-16 are not declared, so casting them yields unnamed values.
     /// </summary>
     public enum ArbitralDecreeType
     {
@@ -87,5 +87,13 @@ namespace Interop.Elrolor.Model
         //13 общ
         [EfrsbArbitralDecree("о передаче дела на рассмотрение другого арбитражного суда")]
         ArbitralDecree27 = 27,
+        /// <summary>
+        /// The voluntary-arrangement acts the statistics of the EFRSB data form count (112); their
+        /// numbers are two of those the list above leaves free.
+        /// </summary>
+        [EfrsbArbitralDecree("об утверждении мирового соглашения")]
+        ApprovalOfVoluntaryArrangement = 2,
+        [EfrsbArbitralDecree("об отмене мирового соглашения")]
+        RepealThePersonalVoluntaryAgreement = 5,
     }
 }

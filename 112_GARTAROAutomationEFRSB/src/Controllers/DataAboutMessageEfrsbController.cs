@@ -235,7 +235,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
             data.DebtorId = manProcRow.deptor_id;
             data.ManProcId = manProcRow.manproc_id;
             data.ProcedureName = GetProcedureName(manProcRow);
-            data.MessageType = MessageType.MSG_PUBL_ARBITRAL_DECREE;
+            data.MessageType = MessageType.ArbitralDecree;
             data.ArbitralDecreeType = arbitralDecreeType;
             data.EventName = GetEventName(data.MessageType);
             // The resolution date takes priority. procedure_start is read without a null check, so
@@ -318,7 +318,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
             data.ManProcId = manProcRow.manproc_id;
             data.ProcedureName = GetProcedureName(manProcRow);
             data.MessageType = GetMessageType(assemblyType, isResult);
-            data.ArbitralDecreeType = ArbitralDecreeType.NONE;
+            data.ArbitralDecreeType = ArbitralDecreeType.None;
             data.EventName = GetEventName(data.MessageType);
             // Dates must be set before the tooltip line, which dereferences both. With MessageType
             // NONE, SetDatesByAssembly sets nothing and .Value throws.
@@ -350,8 +350,8 @@ namespace GARTARO.AutomationEFRSB.Controllers
             data.DebtorId = manProcRow.deptor_id;
             data.ManProcId = manProcRow.manproc_id;
             data.ProcedureName = GetProcedureName(manProcRow);
-            data.MessageType = isCreditorsDemandRegistered ? MessageType.MSG_INCLUDE_CLAIMS_IN : MessageType.MSG_SENDING;
-            data.ArbitralDecreeType = ArbitralDecreeType.NONE;
+            data.MessageType = isCreditorsDemandRegistered ? MessageType.CreditorsDemandRegistered : MessageType.ReceivingCreditorDemand2;
+            data.ArbitralDecreeType = ArbitralDecreeType.None;
             data.EventName = GetEventName(data.MessageType);
             // Dates may stay null here when the relevant claim date is missing. That is why the
             // claim tooltip takes nullable dates.
@@ -393,9 +393,9 @@ namespace GARTARO.AutomationEFRSB.Controllers
             // message instead.
             switch (data.ArbitralDecreeType)
             {
-                case ArbitralDecreeType.DETERMINATION_IF_EIGHT_ENTERED:
-                case ArbitralDecreeType.DETERMINATION_IF_TWENTY_ONE_ENTERED:
-                case ArbitralDecreeType.DETERMINATION_IF_TWENTY_FIVE_ENTERED:
+                case ArbitralDecreeType.ArbitralDecree8:
+                case ArbitralDecreeType.ArbitralDecree21:
+                case ArbitralDecreeType.ArbitralDecree25:
                     data.MessageNumber = row.Ismessage_numberNull() ? string.Empty : row.message_number;
                     if (!row.Ismessage_dateNull() &&
                         row.message_date != default(DateTime))
@@ -553,7 +553,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
             data.EventName = GetEventName(data.MessageType);
             // Whether the claim counts as registered is derived from the stored message type,
             // which keeps the dates consistent with the message kind.
-            SetDatesByCreditorClaim(data, registryDS.CreditorClaim.FirstOrDefault(), messageType == MessageType.MSG_INCLUDE_CLAIMS_IN);
+            SetDatesByCreditorClaim(data, registryDS.CreditorClaim.FirstOrDefault(), messageType == MessageType.CreditorsDemandRegistered);
             data.EventToolTipText = GetCreditorClaimEventToolTipText(data.NeedOccurrenceDate, data.EstimatedDate, GetCreditorName(registryDS));
             data.MessageTypeName = GetMessageTypeName(data.MessageType, data.ArbitralDecreeType);
 
@@ -648,54 +648,54 @@ namespace GARTARO.AutomationEFRSB.Controllers
         }
 
         /// <summary>
-        /// Maps a meeting kind and phase to the register message type. Workers' meetings share the
-        /// creditors' meeting types, and shareholder meetings map to the worker types.
+        /// Maps a meeting kind and phase to the register message type. A builder's creditors'
+        /// meeting shares the creditors' meeting types.
         /// </summary>
         public static MessageType GetMessageType(AssemblyType assemblyType, bool isResult)
         {
             switch (assemblyType)
             {
-                case AssemblyType.MEETING_OF_CREDITORS:
-                    return isResult ? MessageType.MSG_PUBL_RESULT_MEET_CRED : MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED;
-                case AssemblyType.WORKERS_MEETING:
-                    return isResult ? MessageType.MSG_PUBL_RESULT_MEET_CRED : MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED;
-                case AssemblyType.MEETING_OF_CREDITORS_COMMITTEE:
-                    return isResult ? MessageType.MSG_PUBL_RESULT_FIT : MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_FIT;
-                case AssemblyType.SHAREHOLDER_MEETING:
-                    return isResult ? MessageType.MSG_PUBL_WORKER_DECISION : MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_WORF;
-                case AssemblyType.CONSTRUCTION_PARTICIPATION_MEETING:
-                    return isResult ? MessageType.MSG_PUBL_RESULT_PARTSTRST : MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_PSRST;
+                case AssemblyType.Creditors:
+                    return isResult ? MessageType.MeetingResult : MessageType.Meeting;
+                case AssemblyType.BuilderCreditors:
+                    return isResult ? MessageType.MeetingResult : MessageType.Meeting;
+                case AssemblyType.Committee:
+                    return isResult ? MessageType.CommitteeResult : MessageType.Committee;
+                case AssemblyType.Workers:
+                    return isResult ? MessageType.MeetingWorkerResult : MessageType.MeetingWorker;
+                case AssemblyType.Builders:
+                    return isResult ? MessageType.MeetingPartBuildResult : MessageType.MeetingParticipantsBuilding;
                 default:
-                    return MessageType.NONE;
+                    return MessageType.None;
             }
         }
 
         /// <summary>
-        /// Unmapped message types, including NONE, give ItemType.NONE.
+        /// Unmapped message types, including NONE, give ItemType.None.
         /// </summary>
         public static ItemType GetItemType(MessageType messageType)
         {
             switch (messageType)
             {
-                case MessageType.MSG_PUBL_ARBITRAL_DECREE:
-                    return ItemType.PUBLICATION_ARBITRAL_DECREE;
-                case MessageType.MSG_PUBL_RESULT_MEET_CRED:
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED:
-                    return ItemType.MEETING_OF_CREDITORS;
-                case MessageType.MSG_PUBL_RESULT_FIT:
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_FIT:
-                    return ItemType.MEETING_OF_CREDITORS_COMMITTEE;
-                case MessageType.MSG_PUBL_WORKER_DECISION:
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_WORF:
-                    return ItemType.WORKERS_MEETING;
-                case MessageType.MSG_PUBL_RESULT_PARTSTRST:
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_PSRST:
-                    return ItemType.CONSTRUCTION_PARTICIPATION_MEETING;
-                case MessageType.MSG_SENDING:
-                case MessageType.MSG_INCLUDE_CLAIMS_IN:
-                    return ItemType.CREDITOR_CLAIM;
+                case MessageType.ArbitralDecree:
+                    return ItemType.ProcedureProperty;
+                case MessageType.MeetingResult:
+                case MessageType.Meeting:
+                    return ItemType.CreditorsMeeting;
+                case MessageType.CommitteeResult:
+                case MessageType.Committee:
+                    return ItemType.CreditorsCommittee;
+                case MessageType.MeetingWorkerResult:
+                case MessageType.MeetingWorker:
+                    return ItemType.WorkersMeeting;
+                case MessageType.MeetingPartBuildResult:
+                case MessageType.MeetingParticipantsBuilding:
+                    return ItemType.BuildingsMeeting;
+                case MessageType.ReceivingCreditorDemand2:
+                case MessageType.CreditorsDemandRegistered:
+                    return ItemType.CreditorClaim;
             }
-            return ItemType.NONE;
+            return ItemType.None;
         }
 
         /// <summary>
@@ -740,43 +740,43 @@ namespace GARTARO.AutomationEFRSB.Controllers
         /// Event captions shown in the form. An unknown decree under a decree message, or an
         /// unknown message type, returns an empty string.
         /// </summary>
-        public static string GetEventName(MessageType messageType, ArbitralDecreeType arbitralDecree = ArbitralDecreeType.NONE)
+        public static string GetEventName(MessageType messageType, ArbitralDecreeType arbitralDecree = ArbitralDecreeType.None)
         {
             switch (messageType)
             {
-                case MessageType.MSG_PUBL_ARBITRAL_DECREE:
+                case MessageType.ArbitralDecree:
 
                     switch (arbitralDecree)
                     {
-                        case ArbitralDecreeType.NONE:
-                        case ArbitralDecreeType.RECOGNITION_OF_DEBTOR_AS_BANKRUPT_IF_NINETEEN_ENTERED:
+                        case ArbitralDecreeType.None:
+                        case ArbitralDecreeType.ArbitralDecree19:
                             return "Публикация сведений о введении процедуры";
-                        case ArbitralDecreeType.DETERMINATION_IF_EIGHT_ENTERED:
+                        case ArbitralDecreeType.ArbitralDecree8:
                             return "Прекращение производства по делу";
-                        case ArbitralDecreeType.DETERMINATION_IF_TWENTY_ONE_ENTERED:
-                        case ArbitralDecreeType.DETERMINATION_IF_TWENTY_FIVE_ENTERED:
+                        case ArbitralDecreeType.ArbitralDecree21:
+                        case ArbitralDecreeType.ArbitralDecree25:
                             return "Завершение процедуры";
                         default:
                             return String.Empty;
                     }
-                case MessageType.MSG_PUBL_RESULT_MEET_CRED:
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED:
+                case MessageType.MeetingResult:
+                case MessageType.Meeting:
                     return "Собрание кредиторов";
-                case MessageType.MSG_PUBL_RESULT_FIT:
+                case MessageType.CommitteeResult:
                     return "Комитет кредиторов";
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_FIT:
+                case MessageType.Committee:
                     return "Комитет кредиторов";
-                case MessageType.MSG_PUBL_WORKER_DECISION:
+                case MessageType.MeetingWorkerResult:
                     return "Собрание работников";
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_WORF:
+                case MessageType.MeetingWorker:
                     return "Собрание работников";
-                case MessageType.MSG_PUBL_RESULT_PARTSTRST:
+                case MessageType.MeetingPartBuildResult:
                     return "Собрание дольщиков";
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_PSRST:
+                case MessageType.MeetingParticipantsBuilding:
                     return "Собрание дольщиков";
-                case MessageType.MSG_SENDING:
+                case MessageType.ReceivingCreditorDemand2:
                     return "Получение требования кредитора";
-                case MessageType.MSG_INCLUDE_CLAIMS_IN:
+                case MessageType.CreditorsDemandRegistered:
                     return "Включение требования в РТК";
             }
 
@@ -857,7 +857,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
         /// </summary>
         public static DateTime GetEstimatedDate(DateTime NeedOccurrenceDate, int period)
         {
-            return new WorkCalendarManager(Settings.Instance.AConnectedFMRoot).GetLastWorkDateForPeriod(NeedOccurrenceDate, period);
+            return new WorkCalendarManager(OBVEVO.Common.Settings.Instance.AConnectedFMRoot).GetLastWorkDateForPeriod(NeedOccurrenceDate, period);
         }
 
         /// <summary>
@@ -869,22 +869,22 @@ namespace GARTARO.AutomationEFRSB.Controllers
             {
                 case DBCommon.ManagerProcedureType.ObservationNew:
                 case DBCommon.ManagerProcedureType.Observation:
-                    return ArbitralDecreeType.PUBLICATION_MSG_PUBL_ARBITRAL_DECREE_IF_ELEVEN_ENTERED;
+                    return ArbitralDecreeType.ArbitralDecree11;
                 case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
                 case DBCommon.ManagerProcedureType.CompetitiveProceedings:
                 case DBCommon.ManagerProcedureType.AbsentDebtorNew:
                 case DBCommon.ManagerProcedureType.AbsentDebtor:
-                    return ArbitralDecreeType.RECOGNITION_OF_DEBTOR_AS_BANKRUPT_IF_SEVENTEEN_ENTERED;
+                    return ArbitralDecreeType.ArbitralDecree7;
                 case DBCommon.ManagerProcedureType.ExternalManagementNew:
                 case DBCommon.ManagerProcedureType.ExternalManagement:
-                    return ArbitralDecreeType.OF_PUBLICATION_MSG_PUBL_ARBITRAL_DECREE_IF_ONE_ENTERED;
+                    return ArbitralDecreeType.ArbitralDecree1;
                 case DBCommon.ManagerProcedureType.DebtRestructuring:
-                    return ArbitralDecreeType.RECOGNITION_DEBTOR_BANKRUPT_INTRODUCTION_RESTRUCTURING_IF_EIGHTEEN_ENTERED;
+                    return ArbitralDecreeType.ArbitralDecree18;
                 case DBCommon.ManagerProcedureType.PropertyRealization:
                 case DBCommon.ManagerProcedureType.DeceasedDebtor:
-                    return ArbitralDecreeType.RECOGNITION_OF_DEBTOR_AS_BANKRUPT_IF_NINETEEN_ENTERED;
+                    return ArbitralDecreeType.ArbitralDecree19;
                 default:
-                    return ArbitralDecreeType.NONE;
+                    return ArbitralDecreeType.None;
             }
         }
 
@@ -900,17 +900,17 @@ namespace GARTARO.AutomationEFRSB.Controllers
         {
             switch (messageType)
             {
-                case MessageType.MSG_PUBL_RESULT_MEET_CRED:
-                case MessageType.MSG_PUBL_RESULT_PARTSTRST:
-                case MessageType.MSG_PUBL_RESULT_FIT:
-                case MessageType.MSG_PUBL_WORKER_DECISION:
+                case MessageType.MeetingResult:
+                case MessageType.MeetingPartBuildResult:
+                case MessageType.CommitteeResult:
+                case MessageType.MeetingWorkerResult:
                     data.NeedOccurrenceDate = assemblyRow.assembly_date;
                     data.EstimatedDate = GetEstimatedDate(data.NeedOccurrenceDate.Value, FIVE_WORKING_DAYS);
                     break;
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED:
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_WORF:
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_FIT:
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_PSRST:
+                case MessageType.Meeting:
+                case MessageType.MeetingWorker:
+                case MessageType.Committee:
+                case MessageType.MeetingParticipantsBuilding:
                     data.EstimatedDate = assemblyRow.assembly_date.AddDays(-1);
                     data.NeedOccurrenceDate = data.EstimatedDate.Value.AddDays(MEETING_DATE_PERIOD);
                     break;
@@ -951,48 +951,48 @@ namespace GARTARO.AutomationEFRSB.Controllers
         {
             switch (messageType)
             {
-                case MessageType.MSG_PUBL_ARBITRAL_DECREE:
+                case MessageType.ArbitralDecree:
                     {
                         switch (arbitralDecreeType)
                         {
-                            case ArbitralDecreeType.PUBLICATION_MSG_PUBL_ARBITRAL_DECREE_IF_ELEVEN_ENTERED:
+                            case ArbitralDecreeType.ArbitralDecree11:
                                 return "О введении Н";
-                            case ArbitralDecreeType.OF_PUBLICATION_MSG_PUBL_ARBITRAL_DECREE_IF_ONE_ENTERED:
+                            case ArbitralDecreeType.ArbitralDecree1:
                                 return "О введении ВУ";
-                            case ArbitralDecreeType.RECOGNITION_OF_DEBTOR_AS_BANKRUPT_IF_SEVENTEEN_ENTERED:
+                            case ArbitralDecreeType.ArbitralDecree7:
                                 return "О признании должника банкротом и открытии КП";
-                            case ArbitralDecreeType.RECOGNITION_DEBTOR_BANKRUPT_INTRODUCTION_RESTRUCTURING_IF_EIGHTEEN_ENTERED:
+                            case ArbitralDecreeType.ArbitralDecree18:
                                 return "О признании обоснованным заявления о признании гражданина банкротом и введении РД";
-                            case ArbitralDecreeType.RECOGNITION_OF_DEBTOR_AS_BANKRUPT_IF_NINETEEN_ENTERED:
+                            case ArbitralDecreeType.ArbitralDecree19:
                                 return "О признании гражданина банкротом и введении РИ";
-                            case ArbitralDecreeType.DETERMINATION_IF_EIGHT_ENTERED:
+                            case ArbitralDecreeType.ArbitralDecree8:
                                 return "О прекращении производства по делу";
-                            case ArbitralDecreeType.DETERMINATION_IF_TWENTY_ONE_ENTERED:
+                            case ArbitralDecreeType.ArbitralDecree21:
                                 return "О завершении реструктуризации долгов гражданина";
-                            case ArbitralDecreeType.DETERMINATION_IF_TWENTY_FIVE_ENTERED:
+                            case ArbitralDecreeType.ArbitralDecree25:
                                 return "О завершении реализации имущества гражданина";
                         }
                         break;
                     }
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED:
+                case MessageType.Meeting:
                     return "Сообщение о собрании кредиторов";
-                case MessageType.MSG_PUBL_RESULT_MEET_CRED:
+                case MessageType.MeetingResult:
                     return "Сообщение о результатах проведения собрания кредиторов";
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_FIT:
+                case MessageType.Committee:
                     return "Уведомление о проведении комитета кредиторов";
-                case MessageType.MSG_PUBL_RESULT_FIT:
+                case MessageType.CommitteeResult:
                     return "Сообщение о результатах проведения комитета кредиторов";
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_WORF:
+                case MessageType.MeetingWorker:
                     return "Уведомление о проведении собрания работников";
-                case MessageType.MSG_PUBL_WORKER_DECISION:
+                case MessageType.MeetingWorkerResult:
                     return "Сведения о решениях, принятых собранием работников";
-                case MessageType.MSG_PUBL_ASSEMBLY_SCHEDULED_PSRST:
+                case MessageType.MeetingParticipantsBuilding:
                     return "Уведомление о проведении собрания участников строительства";
-                case MessageType.MSG_PUBL_RESULT_PARTSTRST:
+                case MessageType.MeetingPartBuildResult:
                     return "Сообщение о результатах проведения собрания участников строительства";
-                case MessageType.MSG_SENDING:
+                case MessageType.ReceivingCreditorDemand2:
                     return "Уведомление о получении требований кредитора";
-                case MessageType.MSG_INCLUDE_CLAIMS_IN:
+                case MessageType.CreditorsDemandRegistered:
                     return "Сообщение о включении заявленных требований в реестр требований кредиторов";
             }
 

@@ -199,7 +199,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
       row.manager_procedure_id = procedureInfo.ManProcId;
       row.debtor_id = procedureInfo.Debtor.Id;
       DBCommon.ManagerProcedureType manType = DBCommon.GetProcedureType(procedureInfo.ProcedureType);
-      row.message_type = (short)MessageType.EFRSBMessageType_14_04;
+      row.message_type = (short)MessageType.ArbitralDecree;
       row.message_arbitral_decree_type = (short)DataAboutMessageEfrsbController.GetArbitralDecreeByProcedure(manType);
       DateTime date;
       // An empty or unparsable DateResolution falls through to OrderDate.
@@ -216,7 +216,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
       // The estimated date is always 30 days after the due date, e.g. a resolution on 1 March
       // gives 31 March.
       row.date_estimated = row.date_need_occurrence.AddDays(30);
-      row.item_type = (short)ItemType.EFRSBItemType_1;
+      row.item_type = (short)GARTARO.EFRSB.DB.Models.ItemType.ProcedureProperty;
     }
 
     /// <summary>
@@ -238,7 +238,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
       row.debtor_id = manProcRow.deptor_id;
       row.item_id = assemblyRow.assembly_id;
       row.message_type = (short)messType;
-      row.message_arbitral_decree_type = (short)ArbitralDecreeType.NotApplicable;
+      row.message_arbitral_decree_type = (short)ArbitralDecreeType.None;
       SetDatesByAssembly(row, assemblyRow, messType);
       row.item_type = (short)DataAboutMessageEfrsbController.GetItemType(messType);
     }
@@ -257,20 +257,20 @@ namespace GARTARO.AutomationEFRSB.Controllers
     {
       switch (messageType)
       {
-        case MessageType.EFRSBMessageType_05_014:
-        case MessageType.EFRSBMessageType_14_041:
-        case MessageType.EFRSBMessageType_06_018:
-        case MessageType.EFRSBMessageType_14_091:
+        case MessageType.Meeting:
+        case MessageType.MeetingWorker:
+        case MessageType.Committee:
+        case MessageType.MeetingParticipantsBuilding:
           // Meeting notices are due before the meeting: estimated is the day before it and the
           // need date is 43 days earlier still. For example, a meeting on 15 May gives an
           // estimated date of 14 May and a need date of 1 April.
           row.date_estimated = assemblyDate.AddDays(-1);
           row.date_need_occurrence = row.date_estimated.AddDays(-43);
           break;
-        case MessageType.EFRSBMessageType_18:
-        case MessageType.EFRSBMessageType_24://Сообщение о результатах рассмотрения обоснованности жалоб на решения собрания кредиторов
-        case MessageType.EFRSBMessageType_25://Сообщение об утверждении результатов собрания кредиторов
-        case MessageType.EFRSBMessageType_27:
+        case MessageType.MeetingResult:
+        case MessageType.MeetingPartBuildResult://Сообщение о результатах рассмотрения обоснованности жалоб на решения собрания кредиторов
+        case MessageType.CommitteeResult://Сообщение об утверждении результатов собрания кредиторов
+        case MessageType.MeetingWorkerResult:
           // Result notices start on the meeting day itself. The estimated date is then taken from
           // GetEstimatedDate with 5 as its argument.
           row.date_need_occurrence = assemblyDate;
@@ -331,7 +331,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
       // Null or empty XML, a deserialization error and a message without an arbitral decree all
       // give NotApplicable, so callers cannot tell these cases apart.
       if (string.IsNullOrEmpty(xmlText))
-        return ArbitralDecreeType.NotApplicable;
+        return ArbitralDecreeType.None;
       try
       {
         return GeеArbitralDecreeType(
@@ -340,7 +340,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
       catch (Exception e)
       {
         _log.Error("Произошла ошибка при получении номера судебного акта", e);
-        return ArbitralDecreeType.NotApplicable;
+        return ArbitralDecreeType.None;
       }
     }
 
@@ -352,7 +352,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
     private static ArbitralDecreeType GeеArbitralDecreeType(Models.MessageData.MessageDataModel message)
     {
       if (message?.MessageInfo?.MessageInfo is not ArbitralDecreeModel arbitralDecree)
-        return ArbitralDecreeType.NotApplicable;
+        return ArbitralDecreeType.None;
       // If the parse fails or ArbitralDecreeInfo is null, type keeps its default value, which is
       // the enum's zero member and not necessarily NotApplicable.
       System.Enum.TryParse(arbitralDecree.ArbitralDecreeInfo?.Id.ToString(), out ArbitralDecreeType type);

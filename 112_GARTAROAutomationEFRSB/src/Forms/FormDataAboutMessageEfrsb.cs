@@ -301,7 +301,7 @@ namespace GARTARO.AutomationEFRSB.Forms
             switch (GetDataInfo.ArbitralDecreeType)
             {
                 case ArbitralDecreeType.ApprovalOfVoluntaryArrangement:
-                case ArbitralDecreeType.ApprovalOfThePersonalVoluntaryArrangement:
+                case ArbitralDecreeType.ArbitralDecree20:
                 case ArbitralDecreeType.RepealThePersonalVoluntaryAgreement:
                     EfrsbPostMessage.DoSendStatisticToDatamart(528);
                     break;

@@ -3,10 +3,6 @@ using System.Xml.Serialization;
 using System;
 using GARTARO.AutomationEFRSB.Models.MessageData.Participants;
 using static System.Windows.Forms.VisualStyles.VisualStyleElement;
-using static Interop.Elrolor.Common.MessageGenerator;
-using static Interop.Elrolor.Model.DecisionTypeInfo;
-using Interop.Elrolor.SupportClasses;
-using static Interop.Elrolor.Common.XmlManipulator;
 
 namespace GARTARO.AutomationEFRSB.Models.MessageData
 {

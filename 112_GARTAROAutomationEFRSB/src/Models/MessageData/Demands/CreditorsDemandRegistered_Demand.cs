@@ -1,5 +1,4 @@
 using GARTARO.AutomationEFRSB.Models.MessageData.CodeDescriptions;
-using Interop.Elrolor.SupportClasses;
 using System;
 using System.Xml.Schema;
 using System.Xml.Serialization;
