@@ -1697,3 +1697,16 @@ ALTER TABLE Deptor ADD COLUMN closed boolean NOT NULL DEFAULT false;
 ALTER TABLE DeptorsDebt ADD COLUMN at_dm_for_bidding boolean NOT NULL DEFAULT false;
 -- The key of a debtor's property row (DeptorsPropertyBO.GetByID/Delete).
 ALTER TABLE DeptorsProperty ADD COLUMN ID uuid PRIMARY KEY;
+
+-- ===== Reply periods of requests (GARTARO.PacketRequest.Data RequestSettingsDAO) ===============
+-- request_type holds OBVEVO.Domain.PacketRequest.RequestTypeEnum (as MailOut.type_request does).
+CREATE TABLE PacketRequestSettings (
+    setting_id    serial PRIMARY KEY,
+    request_type  smallint NOT NULL,
+    calendar_days smallint NOT NULL DEFAULT 0
+);
+
+-- ===== Access functions in given SQL ============================================================
+-- IIf(condition, a, b) of the Access dialect, as the packet-request debtor query (PacketRequestDAO) writes it.
+CREATE FUNCTION iif(condition boolean, if_true anyelement, if_false anyelement) RETURNS anyelement
+    LANGUAGE sql IMMUTABLE AS $$ SELECT CASE WHEN condition THEN if_true ELSE if_false END $$;
