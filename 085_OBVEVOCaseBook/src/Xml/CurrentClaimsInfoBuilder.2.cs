@@ -5,8 +5,6 @@ using OBVEVO.CaseBook.Exceptions;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.Repository;
-using OBVEVO.DBHelpers;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -15,9 +13,10 @@ using System.Text;
 using System.Xml;
 using System.Xml.Schema;
 using System.Xml.Serialization;
-using static OBVEVO.CaseBook.Enums;
 using static OBVEVO.Common.StringUtils;
 using static OBVEVO.Data.DBCommon;
+using OBVEVO.DataExchange.DatamartExport.Xml;
+using OBVEVO.DataExchange.Xml;
 
 namespace OBVEVO.CaseBook.Xml
 {
@@ -114,8 +113,8 @@ namespace OBVEVO.CaseBook.Xml
 	        {
                 // Only registry rows whose queue lies between ConfirmedClaim and FinancedClaim
                 // inclusive are exported; the rest are skipped before any contact lookup.
-                if (registryRow.queue < (int)ClaimQueue.ConfirmedClaim ||
-                    registryRow.queue > (int)ClaimQueue.FinancedClaim)
+                if (registryRow.queue < (int)CreditorRegistryQueueType.EleventhQueue ||
+                    registryRow.queue > (int)CreditorRegistryQueueType.ThirdQueueWithoutRights)
                     continue;
                 
                 Кредитор кредиторInfo = null;
@@ -211,7 +210,7 @@ namespace OBVEVO.CaseBook.Xml
                 string address = !contactRow.Isa_addressNull() ? contactRow.a_address : String.Empty;
                 // The legal address is filled for organizations only; the postal address below is
                 // filled for both kinds of creditor.
-                creditorInfo.Адрес = Address(index, region, city, address, AddressForm.AddressLine);
+                creditorInfo.Адрес = Address(index, region, city, address, AddressForm.Short);
             }
             else
             {
@@ -229,7 +228,7 @@ namespace OBVEVO.CaseBook.Xml
             string region2 = !contactRow.Isregion2Null() ? contactRow.region2 : String.Empty;
             string city2 = !contactRow.Iscity2Null() ? contactRow.city2 : String.Empty;
             string address2 = !contactRow.Isa_address2Null() ? contactRow.a_address2 : String.Empty;
-            creditorInfo.Адрес_почтовых_уведомлений = Address(index2, region2, city2, address2, AddressForm.AddressLine);
+            creditorInfo.Адрес_почтовых_уведомлений = Address(index2, region2, city2, address2, AddressForm.Short);
 
             // The bank block is written when the bank name, correspondent account or account
             // number is set, or when unstructured requisites are present.
@@ -256,7 +255,7 @@ namespace OBVEVO.CaseBook.Xml
 	    {
 	        if (contactRow.IsinnNull() || string.IsNullOrEmpty(contactRow.inn))
 	        {
-	            if (contactRow.type_id == ContactType.Person.GetGuid())
+	            if (contactRow.type_id == GetGuid(ContactType.Person))
 	                return false;
 	            else
 	                return true;
@@ -265,9 +264,9 @@ namespace OBVEVO.CaseBook.Xml
 	        {
 	            if (contactRow.inn.Length == 12)
 	                return false;
-	            else if (contactRow.type_id == ContactType.Person.GetGuid() && contactRow.inn.Length == 10)
+	            else if (contactRow.type_id == GetGuid(ContactType.Person) && contactRow.inn.Length == 10)
 	                return true;
-	            else if (contactRow.type_id != ContactType.Person.GetGuid())
+	            else if (contactRow.type_id != GetGuid(ContactType.Person))
 	                return true;
 	            else //вообще-то теперь такого не должно быть..
 	            {

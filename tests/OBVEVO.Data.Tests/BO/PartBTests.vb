@@ -220,6 +220,69 @@ Public Class PartBTests
         Assert.Equal(alfa.ID, DeptorDebtsBO.GetDatamartItemsForBidding(_manProcId).ItemsForBidding.Single().item_id)
     End Sub
 
+    <Fact>
+    Public Sub AWorkerIsAPersonContactAndIsDismissedByTheOrderDate()
+        Dim ds As New WorkerDS()
+        Dim worker = WorkerBO.NewWorkerRow(ds)
+        worker.deptor_id = _deptorId
+        worker.lastname = "Петров"
+        worker.firstname = "Пётр"
+        worker.position = "Кладовщик"
+        ds.Worker.AddWorkerRow(worker)
+        WorkerBO.Create(ds)
+
+        Dim saved = WorkerBO.GetById(worker.worker_id).Worker.Single()
+        Assert.Equal("Петров", ContactBO.GetById(saved.contact_id).Contact.Single().lastname)
+        Assert.Equal("Петров Пётр", WorkerBO.GetWorkerName(worker.worker_id))
+        Assert.Empty(WorkerBO.GetFiredWorkerByDeptorId(_deptorId).Worker)
+
+        WorkerBO.DismissWorkersByDate({worker.worker_id}, New Date(2024, 6, 3))
+        Dim fired = WorkerBO.GetFiredWorkerByDeptorId(_deptorId).Worker.Single()
+        Assert.Equal(New Date(2024, 6, 3), fired.order_date)
+    End Sub
+
+    <Fact>
+    Public Sub ACasebookClaimBecomesADraftOfItsCreditorAndIsFoundAgain()
+        Dim docId = Guid.NewGuid()
+        Dim courtClaim As New GARTARO.Domain.CourtCreditorClaim With {.ManProcId = _manProcId, .CreditorName = "ООО ""Поставщик""", .CreditorINN = "7701234567",
+            .CreditorOGRN = "1027700000001", .CasebookDocId = docId, .QueueNumber = 3, .Part = 2, .ClaimSum = 1500D}
+        Dim contactId = CaseBookContactBO.CreateContactWithInnOgrn(courtClaim)
+        Dim registryId = CaseBookCreditorRegistryBO.CreateRegistryFromCasebookData(courtClaim, contactId)
+        Dim courtDoc As New GARTARO.Domain.CourtDocInfo With {.Name = "А40-1/2024", .PublishDate = New Date(2024, 2, 1)}
+        Dim claimId = CaseBookCreditorClaimBO.CreateClaim(courtClaim, registryId, courtDoc, "Определение")
+
+        Dim draft = CreditorClaimBO.GetById(claimId)
+        Assert.False(draft.include)
+        Assert.Equal("Определение от 01.02.2024 А40-1/2024", draft.reason)
+        Assert.Equal(claimId, CaseBookCreditorClaimBO.GetClaimByCasebookInfo(docId, registryId, contactId, _manProcId, 1500D).CreditorClaim.Single().claim_id)
+        Dim listed = CaseBookCreditorClaimBO.GetClaimsByManProcId(_manProcId).Single()
+        Assert.Equal("7701234567", listed.CreditorINN)
+        Assert.Equal(CByte(3), listed.QueueNumber)
+        Assert.Equal(docId, listed.CasebookDocId)
+    End Sub
+
+
+    <Fact>
+    Public Sub RegistryFiltersNameTheQueueAndPartAndNarrowTheClaimsByTheCreditor()
+        Dim first = AddClaim("ООО Альфа", 3, 1, 1000D, New Date(2024, 3, 1))
+        Dim second = AddClaim("ООО Бета", 3, 1, 2000D, New Date(2024, 3, 1))
+        For Each item In {New With {.Claim = first, .Inn = "7700000001"}, New With {.Claim = second, .Inn = "7700000002"}}
+            Dim contactId = Guid.NewGuid()
+            Execute(String.Format("INSERT INTO Contact (contact_id, lastname, inn) VALUES ('{0}', 'Кредитор', '{1}'); UPDATE CreditorRegistry SET contact_id = '{0}' WHERE registry_id = '{2}'", contactId, item.Inn, item.Claim.registry_id))
+        Next
+
+        Dim thirdFirst = FO.RegistryClaimFO.Instance.PredefinedFilters.Cast(Of GARTARO.Filters.Core.NamedCustomDBFilter)().Single(Function(f) f.Name = "Третья очередь (часть 1)")
+        Dim queueParams As New BaseFilterParams(thirdFirst)
+        Assert.Contains("Registry.filter_queue", queueParams.FilterWhere)
+        Assert.Equal({"3", "1"}, queueParams.FilterParams.Cast(Of IDataParameter)().Select(Function(p) p.Value.ToString()).ToArray())
+        Assert.True(FO.RegistryClaimFO.IsNoArchiveFilter(FO.RegistryClaimFO.Instance.SecondPredefinedFilters.Cast(Of GARTARO.Filters.Core.NamedCustomDBFilter)().Last()))
+
+        Dim innSpec = FO.RegistryFO.F.Cast(Of GARTARO.Filters.Core.FilterItemSpec)().OfType(Of GARTARO.Filters.Core.SFISpec)().Single(Function(s) s.Title = "ИНН кредитора")
+        Dim byInn = FO.FOHelper.Filter(FO.RegistryFO.F, "ИНН", innSpec.CreateField(GARTARO.Filters.Core.CompareStringVariants.Equal, "7700000002", True))
+        Dim ds As New CreditorRegistryDS()
+        CreditorClaimBO.GetList(_manProcId, 3, 1, ds, False, New BaseFilterParams(byInn))
+        Assert.Equal(second.claim_id, ds.CreditorClaim.Single().claim_id)
+    End Sub
     Public Sub Dispose() Implements IDisposable.Dispose
         DB.CloseDatabaseConnection()
         Using server As New NpgsqlConnection(ConnectionString("postgres"))
