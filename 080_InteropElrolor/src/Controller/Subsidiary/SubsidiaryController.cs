@@ -159,7 +159,7 @@ namespace Interop.Elrolor.Controller.Subsidiary
 
             if (contact.IsPhysical)
             {
-                person.Append(contact.FullName.GetTextToPadezh(Padezh.Nominative));
+                person.Append(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contact.FullName, Padezh.Nominative));
                 if (!string.IsNullOrEmpty(contact.Inn))
                 {
                     slave.AppendFormat(", ИНН {0}", contact.Inn);
@@ -172,7 +172,7 @@ namespace Interop.Elrolor.Controller.Subsidiary
             }
             else
             {
-                person.Append(contact.FullName.GetTextToPadezh(Padezh.Nominative));
+                person.Append(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contact.FullName, Padezh.Nominative));
                 var postal = contact.AddressPostal;
                 var postalAddress = postal != null
                     ? StringUtils.GetFullAddress(postal.PostIndex, postal.Region, postal.City, postal.AAddress)
@@ -231,7 +231,7 @@ namespace Interop.Elrolor.Controller.Subsidiary
 
             if (contact.IsPhysical)
             {
-                person.Append(contact.FullName.GetTextToPadezh(Padezh.Nominative));
+                person.Append(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contact.FullName, Padezh.Nominative));
                 // Citizenship is taken from the postal address country, then the fact address
                 // country, and defaults to "РФ". The parentheses therefore always appear.
                 string citizenship = "РФ";
@@ -262,7 +262,7 @@ namespace Interop.Elrolor.Controller.Subsidiary
 
             else
             {
-                person.Append(contact.FullName.GetTextToPadezh(Padezh.Nominative));
+                person.Append(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contact.FullName, Padezh.Nominative));
                 // The country falls back to "РФ" and is never empty after this. The block below
                 // therefore always runs, and a legal entity always gets "(страна регистрации:
                 // ...)".
@@ -326,7 +326,7 @@ namespace Interop.Elrolor.Controller.Subsidiary
                 // the full-name declension together with the case.
                 var isPodvodnycamen = morfyder.Проанализировать(contact.FullName);
                 var isMassiaMen = Convert.ToBoolean(isPodvodnycamen.РодЧисло);
-                isPhysclear.Append(((string)contact.FullName).GetFIOToPadezh(Padezh.Dative, isMassiaMen));
+                isPhysclear.Append(ExclusionWordsName.GetFIOToPadezh(contact.FullName, Padezh.Dative, isMassiaMen));
                 string citizenship = "РФ";
                 if (contact.AddressPostal != null && !string.IsNullOrEmpty(contact.AddressPostal.Country))
                 {
@@ -357,7 +357,7 @@ namespace Interop.Elrolor.Controller.Subsidiary
             {
                 // Legal entity names are declined as plain text, without the full-name analysis
                 // used for natural persons.
-                isPhysclear.Append(contact.FullName.GetTextToPadezh(Padezh.Dative));
+                isPhysclear.Append(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contact.FullName, Padezh.Dative));
                 var country = contact.AddressPostal?.Country;
                 if (string.IsNullOrEmpty(country))
                 {
