@@ -265,11 +265,11 @@ CREATE TABLE Messages (
 CREATE TABLE Assembly (
     absent_params text,
     assembly_date timestamp,
-    assembly_doc_begin text,
-    assembly_doc_end text,
+    assembly_doc_begin timestamp,
+    assembly_doc_end timestamp,
     assembly_id uuid NOT NULL,
-    assembly_reg_begin text,
-    assembly_reg_end text,
+    assembly_reg_begin timestamp,
+    assembly_reg_end timestamp,
     author uuid,
     base_reestr_vote text,
     base_vote text,
@@ -1428,6 +1428,17 @@ CREATE TABLE ManagerProcedureTeam (
 );
 ALTER TABLE ProcedureList ADD COLUMN managertitle text;
 ALTER TABLE ProcedureList ADD COLUMN padezh_name text;
+-- The manager's title and the kind's name in the genitive for the system procedure kinds (texts of messages).
+UPDATE ProcedureList SET managertitle = 'временный управляющий', padezh_name = 'наблюдения' WHERE shortname = 'Н' AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'конкурсный управляющий', padezh_name = 'конкурсного производства' WHERE shortname IN ('КП', 'ОД') AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'внешний управляющий', padezh_name = 'внешнего управления' WHERE shortname = 'ВУ' AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'финансовый управляющий', padezh_name = 'реструктуризации долгов' WHERE shortname = 'РД' AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'финансовый управляющий', padezh_name = 'реализации имущества' WHERE shortname IN ('РИ', 'УД') AND NOT custom;
+-- Stored declensions of names (GARTARO.NameDeclension.Data), JSON of DeclensionFIOInfo by Deptor/Manager.declension_id.
+CREATE TABLE NameDeclension (
+    declension_id uuid PRIMARY KEY,
+    json text
+);
 CREATE TABLE Suggestion (
     custom boolean,
     id_suggestion uuid PRIMARY KEY,
@@ -1756,6 +1767,7 @@ CREATE TABLE acap_statement (
 );
 
 
+
 -- ===== Subsidiary liability (GARTARO.Subsidiary.Data: control persons, violations, prosecutions) ===
 -- A control person is a Contact in a procedure. Inserts leave control_person_id and violation_id
 -- to the database, while copying a procedure writes MAX + 1 itself: the default takes the next
@@ -1842,6 +1854,9 @@ CREATE TABLE PacketRequestSettings (
 -- IIf(condition, a, b) of the Access dialect, as the packet-request debtor query (PacketRequestDAO) writes it.
 CREATE FUNCTION iif(condition boolean, if_true anyelement, if_false anyelement) RETURNS anyelement
     LANGUAGE sql IMMUTABLE AS $$ SELECT CASE WHEN condition THEN if_true ELSE if_false END $$;
+
+
+
 -- ===== BO part B: creditors' registry, contacts, debtors and their lists =====
 -- A debtor whose case is closed (DeptorBO.Close, DeptorBO.GetOpened).
 -- A debtor's debt shown on the data mart for the bidding (DeptorDebtsBO.UpdateAtDMForBiddingByItemId).
