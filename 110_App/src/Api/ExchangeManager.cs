@@ -1,3 +1,6 @@
+using OBVEVO.Data;
+using OBVEVO.Data.BO;
+using OBVEVO.Common;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -120,7 +123,7 @@ namespace Api
 		/// </summary>
 		public ExchangeManager(DataTransferSettings settings)
 		{
-			DocumentPaths.EnsureRootFolder();
+			FileStorageBO.CreateDataTransferLogsFolder();
 			string datamartUrl = AppConfig.GetInstance().DatamartUrl();
 			this.DatamartClient = new gartaro.datamart.Client(datamartUrl);
 			this._settings = settings;
@@ -207,19 +210,19 @@ namespace Api
 
 		private void OnExceptionRaised(object sender, ExceptionEventArgs e)
 		{
-			this.LogDebug(e.Error().Message);
+			this.LogDebug(e.Error.Message);
 		}
 
 		private void OnFileTransferProgress(object sender, FileTransferEventArgs e)
 		{
 			// Progress is reported in whole kilobytes, truncated: 1,500 bytes are shown as 1.
-			this.LogInfo(string.Format(StringTable.LocalText279(), e.FileName(), e.BytesTransferred() / 1024L));
+			this.LogInfo(string.Format(StringTable.LocalText279(), e.FileName, e.BytesTransferred / 1024L));
 		}
 
 		private void OnServiceError(object sender, ServiceException e)
 		{
 			StringBuilder stringBuilder = new StringBuilder();
-			stringBuilder.AppendFormat(StringTable.LocalText280(), e.Error()).Append(StringTable.LocalText281());
+			stringBuilder.AppendFormat(StringTable.LocalText280(), e.Error).Append(StringTable.LocalText281());
 			this.LogDebug(stringBuilder.ToString());
 		}
 
@@ -241,7 +244,7 @@ namespace Api
 		/// </summary>
 		private bool AuthorizeManager()
 		{
-			AuthStore authStore = new AuthStore(DbConnectionManager.Connection);
+			AuthStore authStore = new AuthStore(DB.g_Connection);
 			if (authStore.HasCompleteAuth(this._manager.Id))
 			{
 				return this.SyncExistingAuth(authStore);
@@ -271,7 +274,7 @@ namespace Api
 		private bool RegisterAuth(AuthStore authStore)
 		{
 			string contractNumber = this._settings.ContractNumber;
-			this.LogInfo(string.Format(StringTable.LocalText285(), this.DatamartClient.BaseUrl));
+			this.LogInfo(string.Format(StringTable.LocalText285(), this.DatamartClient.base_url));
 			this.LogInfo(string.Format(StringTable.LocalText286(), contractNumber));
 			bool result = authStore.TryAssignAuth(this.DatamartClient, this._manager.Id, this._settings.Token, contractNumber);
 			if (result)
@@ -285,7 +288,7 @@ namespace Api
 
 		private void OnAuthUpdated(string message, string kind)
 		{
-			this.LogInfo(string.Format(StringTable.LocalText285(), this.DatamartClient.BaseUrl));
+			this.LogInfo(string.Format(StringTable.LocalText285(), this.DatamartClient.base_url));
 			this.LogInfo(string.Format(StringTable.LocalText288(), kind.Equals(StringTable.LocalText289()) ? StringTable.LocalText291() : StringTable.LocalText290(), message, StringTable.LocalText292()));
 		}
 
@@ -342,7 +345,7 @@ namespace Api
 				stringBuilder.AppendFormat(StringTable.LocalText298(), text);
 				stringBuilder.AppendFormat(StringTable.LocalText299(), uri);
 				stringBuilder.AppendFormat(StringTable.LocalText300(), statusCode);
-				string body = HttpResponseReader.ReadBody(httpWebResponse);
+				string body = HttpResponseReader.GetResponseStr(httpWebResponse);
 				stringBuilder.AppendFormat(StringTable.LocalText301(), body);
 				stringBuilder.Append(StringTable.LocalText122());
 				Log.Error(stringBuilder.ToString(), e);
@@ -423,14 +426,14 @@ namespace Api
 						}
 						Log.DebugFormat(StringTable.LocalText313(), javaScriptSerializer.Serialize(info.debtor));
 						Log.DebugFormat(StringTable.LocalText314(), javaScriptSerializer.Serialize(info.procedure));
-						Log.DebugFormat(StringTable.LocalText315(), info.AmaVersion);
+						Log.DebugFormat(StringTable.LocalText315(), info.GartaroVersion);
 						Log.DebugFormat(StringTable.LocalText316(), info.allow_ctb);
 					}
 					uploadResponce = this.DatamartClient.Upload(info);
 					DateTime now = DateTime.Now;
 					Log.Debug(StringTable.LocalText317());
 					// Runs after every upload call that did not throw, whatever the response says.
-					PictureService.UpdateName(procedureInfo.DataMartFileHash, procedureInfo.ManProcID);
+					DataExchangeBO.UpdateDataMartFileHash(procedureInfo.DataMartFileHash, procedureInfo.ManProcID);
 					// The three-way split covers: response with an archive, where the error text
 					// decides success; response without an archive, metadata only; and no response
 					// at all, which is turned into a generic exception and falls to no catch here,
@@ -501,11 +504,11 @@ namespace Api
 		private string DescribeUploadRequest(gartaro.datamart.Client.UploadInfo info)
 		{
 			StringBuilder stringBuilder = new StringBuilder();
-			stringBuilder.Append(this.DatamartClient.BaseUrl.TrimEnd('/'));
+			stringBuilder.Append(this.DatamartClient.base_url.TrimEnd('/'));
 			stringBuilder.AppendFormat(StringTable.LocalText327(), info.allow_ctb);
-			if (!string.IsNullOrEmpty(info.AmaVersion))
+			if (!string.IsNullOrEmpty(info.GartaroVersion))
 			{
-				stringBuilder.AppendFormat(StringTable.LocalText328(), info.AmaVersion);
+				stringBuilder.AppendFormat(StringTable.LocalText328(), info.GartaroVersion);
 			}
 			stringBuilder.AppendFormat(StringTable.LocalText329(), info.manager.name);
 			stringBuilder.AppendFormat(StringTable.LocalText330(), info.manager.surname);
@@ -553,7 +556,7 @@ namespace Api
 			FedresursMessageSync sync = null;
 			try
 			{
-				sync = new FedresursMessageSync(DbConnectionManager.Connection);
+				sync = new FedresursMessageSync(DB.g_Connection);
 				sync.FoundOuterMessagesEvent += this.OnDebtorsQueued;
 				sync.BatchStarted += this.OnMessagesLoaded;
 				sync.UpdateDbEvent += this.OnBatchStarted;
@@ -656,7 +659,7 @@ namespace Api
 		{
 			// Chooses among three word forms according to the count, so the message agrees
 			// grammatically with the number.
-			this.LogInfoFormat(StringTable.LocalText348(), count, TextUtils.SelectPluralForm(count, StringTable.LocalText349(), StringTable.LocalText350(), StringTable.LocalText351()), caseNo);
+			this.LogInfoFormat(StringTable.LocalText348(), count, StringUtils.GetWordEnding(count, StringTable.LocalText349(), StringTable.LocalText350(), StringTable.LocalText351()), caseNo);
 		}
 
 		private void OnBatchFinished()
@@ -822,11 +825,11 @@ namespace Api
 		/// </summary>
 		private bool HasMainAccount(Guid manProcID)
 		{
-			AccountDataSet accounts = AccountRepository.LoadAccountDataOnConnection(manProcID, (IDbTransaction)null, (IDbConnection)null);
-			AccountDataSet.AccountRow account = null;
-			foreach (AccountDataSet.AccountRow item in accounts.Accounts)
+			AccountDS accounts = AccountBO.GetAll(manProcID, null, null);
+			AccountDS.AccountRow account = null;
+			foreach (AccountDS.AccountRow item in accounts.Account)
 			{
-				if (!item.IsAccountKindNull() && item.AccountKind == 0)
+				if (!item.Isaccount_groupNull() && item.account_group == 0)
 				{
 					account = item;
 					break;
@@ -837,11 +840,11 @@ namespace Api
 
 		private bool HasSpecialAccount(Guid manProcID)
 		{
-			AccountDataSet accounts = AccountRepository.LoadAccountDataOnConnection(manProcID, (IDbTransaction)null, (IDbConnection)null);
-			AccountDataSet.AccountRow account = null;
-			foreach (AccountDataSet.AccountRow item in accounts.Accounts)
+			AccountDS accounts = AccountBO.GetAll(manProcID, null, null);
+			AccountDS.AccountRow account = null;
+			foreach (AccountDS.AccountRow item in accounts.Account)
 			{
-				if (!item.IsAccountKindNull() && item.AccountKind == 1)
+				if (!item.Isaccount_groupNull() && item.account_group == 1)
 				{
 					account = item;
 					break;
@@ -852,21 +855,21 @@ namespace Api
 
 		private bool HasEntries(Guid debtorID)
 		{
-			return EntryRepository.LoadById(debtorID, (IDbConnection)null).Items.Count > 0;
+			return DeptorAccountBO.GetByDeptorId(debtorID, null).DeptorAccount.Count > 0;
 		}
 
 		private bool HasCodedEntries(Guid debtorID)
 		{
-			return EntryRepository.LoadByIdAndCode(debtorID, 1).Items.Count > 0;
+			return DeptorAccountBO.GetByDeptorIdAndAccountType(debtorID, 1).DeptorAccount.Count > 0;
 		}
 
 		private string GetProcedureTypeName(Guid procedureTypeId)
 		{
-			RecordSet2 procedureTypes = RecordQueries.LoadByIdInTransaction(procedureTypeId, (IDbTransaction)null, (IDbConnection)null);
+			ProcedureDS procedureTypes = ProcedureBO.GetById(procedureTypeId, (IDbTransaction)null, (IDbConnection)null);
 			string result = string.Empty;
-			if (procedureTypes.Items.Count > 0)
+			if (procedureTypes.Procedure.Count > 0)
 			{
-				result = !procedureTypes.Items[0].IsProcTypeNull() ? procedureTypes.Items[0].ProcType : string.Empty;
+				result = !procedureTypes.Procedure[0].IsshortnameNull() ? procedureTypes.Procedure[0].shortname : string.Empty;
 			}
 			return result;
 		}
@@ -985,7 +988,7 @@ namespace Api
 		{
 			// Signalled first, so RequestCancel can go ahead even if a later line throws.
 			this._workerStarted.Set();
-			Bucket state = Bucket.Completed;
+			Bucket state = Bucket.Tertiary;
 			int num = this.Procedures.Where(p => p.AllowSendRegistryToDatamart || p.AllowSendReportToDatamart || p.AllowSendKmToDatamart || p.AllowSendRttToDatamart).Count();
 			string partSeparator = StringTable.LocalText385();
 			int partNumber = 1;
@@ -1172,7 +1175,7 @@ namespace Api
 						// Each returned line starts with one of two prefixes. The first prefix
 						// sends the rest of the line to the info log, the second to the debug log;
 						// lines with neither prefix are dropped.
-						List<string> list = EvronoModuleHost.ProcessEvronoData(DbConnectionManager.Connection.ConnectionString);
+						List<string> list = EvronoModuleHost.ProcessEvronoData(DB.g_Connection.ConnectionString);
 						string text = StringTable.LocalText425();
 						string text2 = StringTable.LocalText426();
 						foreach (string item in list)
@@ -1230,7 +1233,7 @@ namespace Api
 		/// </summary>
 		public static string FormatStepNumber(int partNumber)
 		{
-			return TextUtils.ToRomanNumeral(partNumber);
+			return StringUtils.ToRomanNumber(partNumber);
 		}
 
 		/// <summary>
@@ -1241,14 +1244,14 @@ namespace Api
 		/// </summary>
 		private void RefreshFileFlags()
 		{
-			ManagerDataSet managers = DebtorRepository2.LoadAll((IDbTransaction)null);
+			ManagerDS managers = ManagerBO.GetAll(null);
 			try
 			{
-				OrderDataAccess.DeactivateAll();
+				DeptorDebtsBO.UpdateHasPinnedFileAllToFalse();
 				List<string> list = new List<string>();
-				foreach (ManagerDataSet.ManagerRow item in managers.Managers)
+				foreach (ManagerDS.ManagerRow item in managers.Manager)
 				{
-					list.Add(DocumentPaths.GetFullFilePathById(item.Column01, (IDbTransaction)null));
+					list.Add(FileStorageBO.GetManagerFolderPath(item.manager_id, (IDbTransaction)null));
 				}
 				List<string> list2 = new List<string>();
 				foreach (string item2 in list)
@@ -1273,7 +1276,7 @@ namespace Api
 							{
 								// A folder name that is not a valid Guid throws FormatException.
 								// That is logged, and only that folder is skipped.
-								OrderDataAccess.SetActiveFlag(new Guid(Path.GetFileName(path2)), true, (IDbTransaction)null);
+								DeptorDebtsBO.UpdateHasPinnedFile(new Guid(Path.GetFileName(path2)), true, (IDbTransaction)null);
 							}
 							catch (ArgumentNullException ex)
 							{
@@ -1305,11 +1308,11 @@ namespace Api
 			}
 			try
 			{
-				RecordRepository2.DeactivateAll();
+				ItemListBO.UpdateHasPinnedFileAllToFalse();
 				List<string> list3 = new List<string>();
-				foreach (ManagerDataSet.ManagerRow item4 in managers.Managers)
+				foreach (ManagerDS.ManagerRow item4 in managers.Manager)
 				{
-					list3.Add(DocumentPaths.GetFullFilePathById(item4.Column01, (IDbTransaction)null));
+					list3.Add(FileStorageBO.GetManagerFolderPath(item4.manager_id, (IDbTransaction)null));
 				}
 				List<string> list4 = new List<string>();
 				foreach (string item5 in list3)
@@ -1332,7 +1335,7 @@ namespace Api
 						{
 							try
 							{
-								RecordRepository2.SetActiveFlag(new Guid(Path.GetFileName(path4)), true, (IDbTransaction)null);
+								ItemListBO.UpdateHasPinnedFile(new Guid(Path.GetFileName(path4)), true, (IDbTransaction)null);
 							}
 							catch (ArgumentNullException ex6)
 							{
@@ -1364,11 +1367,11 @@ namespace Api
 			}
 			try
 			{
-				AccountRepository2.ClearPendingFlags();
+				AccountTransactionBO.UpdateHasPinnedFileAllToFalse();
 				List<string> list5 = new List<string>();
-				foreach (ManagerDataSet.ManagerRow item7 in managers.Managers)
+				foreach (ManagerDS.ManagerRow item7 in managers.Manager)
 				{
-					list5.Add(DocumentPaths.GetFullFilePathById(item7.Column01, (IDbTransaction)null));
+					list5.Add(FileStorageBO.GetManagerFolderPath(item7.manager_id, (IDbTransaction)null));
 				}
 				List<string> list6 = new List<string>();
 				foreach (string item8 in list5)
@@ -1396,7 +1399,7 @@ namespace Api
 							{
 								try
 								{
-									AccountRepository2.UpdateFlag(new Guid(Path.GetFileName(path7)), true, (IDbTransaction)null);
+									AccountTransactionBO.UpdateHasPinnedFile(new Guid(Path.GetFileName(path7)), true, (IDbTransaction)null);
 								}
 								catch (ArgumentNullException ex11)
 								{
@@ -1458,11 +1461,11 @@ namespace Api
 						// catch below.
 						long num2 = long.Parse(item[1].ToString());
 						string text3 = string.Empty;
-						DataTransferForm.ContentSyncModel.BndFileModel model;
+						OBVEVO.DataExchange.DataTransferForm.ContentSyncModel.BndFileModel model;
 						try
 						{
 							text3 = File.ReadAllText(text2, Encoding.UTF8);
-							model = JsonConvert.DeserializeObject<DataTransferForm.ContentSyncModel.BndFileModel>(text3);
+							model = JsonConvert.DeserializeObject<OBVEVO.DataExchange.DataTransferForm.ContentSyncModel.BndFileModel>(text3);
 						}
 						catch
 						{
@@ -1471,7 +1474,7 @@ namespace Api
 								CopyFile(StringTable.LocalText450() + text2, Path.Combine(tempFolder, fileName), true);
 								string text4 = File.ReadAllText(Path.Combine(tempFolder, fileName), Encoding.UTF8);
 								File.Delete(Path.Combine(tempFolder, fileName));
-								model = JsonConvert.DeserializeObject<DataTransferForm.ContentSyncModel.BndFileModel>(text4);
+								model = JsonConvert.DeserializeObject<OBVEVO.DataExchange.DataTransferForm.ContentSyncModel.BndFileModel>(text4);
 							}
 							else
 							{
@@ -1570,7 +1573,7 @@ namespace Api
 		private bool EnsureDatamartAuth()
 		{
 			bool result = false;
-			AuthStore authStore = new AuthStore(DbConnectionManager.Connection);
+			AuthStore authStore = new AuthStore(DB.g_Connection);
 			if (authStore.HasCompleteAuth(this._settings.ManagerId))
 			{
 				if (authStore.GetAuthKind(this._settings.ManagerId) == StringTable.LocalText289())
@@ -1579,7 +1582,7 @@ namespace Api
 				}
 				else
 				{
-					this.LogInfoFormat(StringTable.LocalText285(), this.DatamartClient.BaseUrl);
+					this.LogInfoFormat(StringTable.LocalText285(), this.DatamartClient.base_url);
 					this.LogDebug(StringTable.LocalText456());
 					this.LogDebug(StringTable.LocalText457());
 					this.LogDebug(StringTable.LocalText458());
@@ -1694,8 +1697,8 @@ namespace Api
 		{
 			string lastId = null;
 			gartaro.datamart.Имущество_для_экспозиции_digest digest = null;
-			Dictionary<Guid, bool> orderFlags = OrderDataAccess.GetFlagsById(manProcId);
-			Dictionary<Guid, bool> recordFlags = RecordRepository2.LoadFlagMap(manProcId);
+			Dictionary<Guid, bool> orderFlags = DeptorDebtsBO.GetDMItemsForBiddingIdsAndStatus(manProcId);
+			Dictionary<Guid, bool> recordFlags = ItemListBO.GetDMItemsForBiddingIdsAndStatus(manProcId);
 			Dictionary<Guid, bool> exposedIds = new Dictionary<Guid, bool>();
 			List<Guid> recordsToEnable = new List<Guid>();
 			List<Guid> ordersToEnable = new List<Guid>();
@@ -1751,19 +1754,19 @@ namespace Api
 			}
 			if (recordsToEnable.Count > 0)
 			{
-				RecordRepository2.SetFlagForMany(recordsToEnable, true);
+				ItemListBO.UpdateAtDMForBiddingByItemId(recordsToEnable, true);
 			}
 			if (recordsToDisable.Count > 0)
 			{
-				RecordRepository2.SetFlagForMany(recordsToDisable, false);
+				ItemListBO.UpdateAtDMForBiddingByItemId(recordsToDisable, false);
 			}
 			if (ordersToEnable.Count > 0)
 			{
-				OrderDataAccess.SetFlagForIds(ordersToEnable, true);
+				DeptorDebtsBO.UpdateAtDMForBiddingByItemId(ordersToEnable, true);
 			}
 			if (ordersToDisable.Count > 0)
 			{
-				OrderDataAccess.SetFlagForIds(ordersToDisable, false);
+				DeptorDebtsBO.UpdateAtDMForBiddingByItemId(ordersToDisable, false);
 			}
 		}
 
@@ -2056,7 +2059,7 @@ namespace Api
 			try
 			{
 				DebtAnalyticsService analyticsService = new DebtAnalyticsService();
-				AnalyticsClient client = new AnalyticsClient(AppConfig.GetInstance().AnalyticsUrl(), StringTable.LocalText81(), this._settings.Token, null);
+				App.Clients.AnalyticsClient client = new App.Clients.AnalyticsClient(AppConfig.GetInstance().AnalyticsUrl(), StringTable.LocalText81(), this._settings.Token, null);
 				foreach (DataTransferProcedureInfo item in this.Procedures)
 				{
 					DebtorsDataSet debts = analyticsService.LoadByGuid(item.ManProcID);
@@ -2171,7 +2174,7 @@ namespace Api
 			{
 				DebtAnalyticsService analyticsService = new DebtAnalyticsService();
 				int num = analyticsService.GetCount();
-				AnalyticsClient client = new AnalyticsClient(AppConfig.GetInstance().AnalyticsUrl(), StringTable.LocalText81(), this._settings.Token, null);
+				App.Clients.AnalyticsClient client = new App.Clients.AnalyticsClient(AppConfig.GetInstance().AnalyticsUrl(), StringTable.LocalText81(), this._settings.Token, null);
 				// Asks for one more item than the local count.
 				Dictionary<Guid, Interop.Mimelio.DebtorAnalytics.Model.DebtAnalyticData> analytics = client.GetAllDebtAnalytics(num + 1);
 				if (analytics != null)
@@ -2253,8 +2256,8 @@ namespace Api
 		private void PrepareLog()
 		{
 			DateTime specifiedDateTime = DateTime.Now;
-			QueryResult users = RecordCommands.LoadById(this._settings.UserId);
-			if (users.Items.Count == 0)
+			UserDS users = UserBO.GetById(this._settings.UserId);
+			if (users.User.Count == 0)
 			{
 				throw new ArgumentException(StringTable.LocalText521());
 			}
@@ -2263,16 +2266,16 @@ namespace Api
 			if (string.IsNullOrEmpty(logFilePath))
 			{
 				userLogFolder = string.Empty;
-				if (!users.Items[0].IsLogFolderNull())
+				if (!users.User[0].IsloginNull())
 				{
-					userLogFolder = users.Items[0].LogFolder;
+					userLogFolder = users.User[0].login;
 				}
 				logFilePath = this.BuildLogFileName(specifiedDateTime, userLogFolder);
 			}
 			this._exchangeLogId = this.CreateExchangeLog(specifiedDateTime, logFilePath);
 			if (!Path.IsPathRooted(logFilePath))
 			{
-				logFilePath = Path.Combine(DocumentPaths.GetConfiguredRootPath(), logFilePath);
+				logFilePath = Path.Combine(FileStorageBO.GetDataTransferLogsPath(), logFilePath);
 			}
 			string directoryName = Path.GetDirectoryName(logFilePath);
 			if (!Directory.Exists(directoryName))
@@ -2281,10 +2284,10 @@ namespace Api
 			}
 			foreach (DataTransferProcedureInfo item in this.Procedures)
 			{
-				PictureService.UpdateDate(specifiedDateTime, item.ManProcID);
+				DataExchangeBO.UpdateDataExchangeFinishTime(specifiedDateTime, item.ManProcID);
 			}
-			users.Items[0].LastExchangeDate = specifiedDateTime;
-			RecordCommands.UpdateEntry(users, (IDbConnection)null);
+			users.User[0].data_exchange_finish = specifiedDateTime;
+			UserBO.Update(users, null);
 			try
 			{
 				this._logWriter = new StreamWriter(logFilePath, false, Encoding.UTF8);
@@ -2321,20 +2324,20 @@ namespace Api
 				this.CompleteExchangeLog(expirationDateTime, message);
 				foreach (DataTransferProcedureInfo item in this.Procedures)
 				{
-					PictureService.UpdateDate(expirationDateTime, item.ManProcID);
+					DataExchangeBO.UpdateDataExchangeFinishTime(expirationDateTime, item.ManProcID);
 				}
-				QueryResult users = RecordCommands.LoadById(this._settings.UserId);
-				if (users.Items.Count > 0)
+				UserDS users = UserBO.GetById(this._settings.UserId);
+				if (users.User.Count > 0)
 				{
-					users.Items[0].LastExchangeDate = expirationDateTime;
-					RecordCommands.UpdateEntry(users, (IDbConnection)null);
+					users.User[0].data_exchange_finish = expirationDateTime;
+					UserBO.Update(users, null);
 				}
 			}
 			catch (Exception ex)
 			{
 				Log.Error(StringTable.LocalText522(), ex);
 			}
-			Bucket state = Bucket.Completed;
+			Bucket state = Bucket.Tertiary;
 			if (e.Cancelled)
 			{
 				state = Bucket.Primary;
@@ -2349,7 +2352,7 @@ namespace Api
 				}
 				catch (InvalidCastException)
 				{
-					state = Bucket.Completed;
+					state = Bucket.Tertiary;
 				}
 			}
 			this.Completed?.Invoke(state);
@@ -2362,44 +2365,44 @@ namespace Api
 
 		private DataTransferManagerInfo LoadManager(Guid managerId)
 		{
-			ManagerDataSet managers = DebtorRepository2.LoadById(managerId);
-			if (managers.Managers.Count == 0)
+			ManagerDS managers = ManagerBO.GetById(managerId);
+			if (managers.Manager.Count == 0)
 			{
 				throw new ArgumentException(StringTable.LocalText524());
 			}
-			ManagerDataSet.ManagerRow manager = managers.Managers[0];
+			ManagerDS.ManagerRow manager = managers.Manager[0];
 			DataTransferManagerInfo dataTransferManagerInfo = new DataTransferManagerInfo();
 			dataTransferManagerInfo.Id = managerId;
-			if (!manager.IsColumn02Null())
+			if (!manager.IsfirstnameNull())
 			{
-				dataTransferManagerInfo.FirstName = manager.Column02;
+				dataTransferManagerInfo.FirstName = manager.firstname;
 			}
-			if (!manager.IsColumn03Null())
+			if (!manager.IslastnameNull())
 			{
-				dataTransferManagerInfo.LastName = manager.Column03;
+				dataTransferManagerInfo.LastName = manager.lastname;
 			}
-			if (!manager.IsColumn04Null())
+			if (!manager.IsmiddlenameNull())
 			{
-				dataTransferManagerInfo.MiddleName = manager.Column04;
+				dataTransferManagerInfo.MiddleName = manager.middlename;
 			}
-			if (!manager.IsColumn37Null())
+			if (!manager.Iselrolor_regnumNull())
 			{
-				dataTransferManagerInfo.ElrolorRegNum = manager.Column37;
+				dataTransferManagerInfo.ElrolorRegNum = manager.elrolor_regnum;
 			}
-			if (!manager.IsColumn55Null())
+			if (!manager.Isrsit_loginNull())
 			{
-				dataTransferManagerInfo.RsitLogin = manager.Column55;
+				dataTransferManagerInfo.RsitLogin = manager.rsit_login;
 			}
-			if (!manager.IsColumn56Null())
+			if (!manager.Isrsit_passwordNull())
 			{
-				string rsitPassword = manager.Column56;
+				string rsitPassword = manager.rsit_password;
 				if (!string.IsNullOrEmpty(rsitPassword))
 				{
 					dataTransferManagerInfo.RsitPassword = CommonHelpers.DecryptText(rsitPassword);
 				}
 			}
-			dataTransferManagerInfo.AllowDatamartOffert = manager.Column52;
-			dataTransferManagerInfo.Inn = !manager.IsColumn30Null() ? manager.Column30 : string.Empty;
+			dataTransferManagerInfo.AllowDatamartOffert = manager.is_accept_data_mart;
+			dataTransferManagerInfo.Inn = !manager.IsinnNull() ? manager.inn : string.Empty;
 			return dataTransferManagerInfo;
 		}
 
@@ -2420,7 +2423,7 @@ namespace Api
 			{
 				throw new Exception(StringTable.LocalText525());
 			}
-			string text = DocumentPaths.GetFileNameById(this._settings.ManagerId, (IDbTransaction)null);
+			string text = FileStorageBO.GetManagerFolderName(this._settings.ManagerId, (IDbTransaction)null);
 			text = Path.Combine(AppConfig.GetInstance().ActiveFolder(), text);
 			if (!Path.IsPathRooted(text))
 			{
@@ -2439,14 +2442,14 @@ namespace Api
 					dataTransferProcedureInfo.AllowSendRttToDatamart = procedure.AllowSendRttToDatamart;
 					dataTransferProcedureInfo.IsDeptorPayer = procedure.IsDeptorPayer;
 					dataTransferProcedureInfo.SendKmForBidding = procedure.SendKmForBidding;
-					ManagerProcedureDataSet procedureData = ProcedureService.LoadByIdentifier(procedure.ManProcID);
-					ManagerProcedureDataSet.ManagerProcedureRow procedureRow;
-					if (procedureData.Items.Count > 0)
+					ManagerProcedureDS procedureData = ManagerProcedureBO.GetByManProcId(procedure.ManProcID);
+					ManagerProcedureDS.ManagerProcedureRow procedureRow;
+					if (procedureData.ManagerProcedure.Count > 0)
 					{
-						procedureRow = procedureData.Items[0];
-						if (!procedureRow.IsCaseNumberNull())
+						procedureRow = procedureData.ManagerProcedure[0];
+						if (!procedureRow.Isverdict_def_idNull())
 						{
-							dataTransferProcedureInfo.CaseNo = procedureRow.CaseNumber;
+							dataTransferProcedureInfo.CaseNo = procedureRow.verdict_def_id;
 						}
 						dataTransferProcedureInfo.DebtorInfo = this.LoadDebtorInfo(procedureData);
 						this.FillProcedureType(procedureData, dataTransferProcedureInfo);
@@ -2501,33 +2504,33 @@ namespace Api
 			}
 		}
 
-		private OBVEVO.Domain.Debtor.DebtorInfo LoadDebtorInfo(ManagerProcedureDataSet procedureData)
+		private OBVEVO.Domain.Debtor.DebtorInfo LoadDebtorInfo(ManagerProcedureDS procedureData)
 		{
-			DebtorTable debtors = PersonRecordLoader.LoadByGuid(procedureData.Items[0].DebtorId);
+			DeptorDS debtors = DataExchangeDeptorBO.GetById(procedureData.ManagerProcedure[0].deptor_id);
 			OBVEVO.Domain.Debtor.DebtorInfo debtorInfo = new OBVEVO.Domain.Debtor.DebtorInfo();
-			if (debtors.Items.Count > 0)
+			if (debtors.Deptor.Count > 0)
 			{
-				DebtorTable.DebtorRow debtor = debtors.Items[0];
-				debtorInfo.ID = debtor.Id;
-				if (!debtor.IsOgrnNull())
+				DeptorDS.DeptorRow debtor = debtors.Deptor[0];
+				debtorInfo.ID = debtor.deptor_id;
+				if (!debtor.IsogrnNull())
 				{
-					debtorInfo.OGRN = debtor.Ogrn;
+					debtorInfo.OGRN = debtor.ogrn;
 				}
-				if (!debtor.IsInnNull())
+				if (!debtor.IsinnNull())
 				{
-					debtorInfo.INN = debtor.Inn;
+					debtorInfo.INN = debtor.inn;
 				}
-				if (!debtor.IsFullNameNull())
+				if (!debtor.IsfullnameNull())
 				{
-					debtorInfo.FullName = debtor.FullName;
+					debtorInfo.FullName = debtor.fullname;
 				}
-				if (!debtor.IsSnilsNull())
+				if (!debtor.IssnilsNull())
 				{
-					debtorInfo.SNILS = debtor.Snils;
+					debtorInfo.SNILS = debtor.snils;
 				}
-				if (!debtor.IsShortNameNull())
+				if (!debtor.IsnameNull())
 				{
-					debtorInfo.ShortName = debtor.ShortName;
+					debtorInfo.ShortName = debtor.name;
 				}
 			}
 			return debtorInfo;
@@ -2535,34 +2538,34 @@ namespace Api
 
 		private Guid CreateExchangeLog(DateTime specifiedDateTime, string logFilePath)
 		{
-			if (RecordCommands.LoadById(this._settings.UserId).Items.Count == 0)
+			if (UserBO.GetById(this._settings.UserId).User.Count == 0)
 			{
 				throw new ArgumentException(StringTable.LocalText529());
 			}
-			ExchangeLogDataSet exchangeLog = new ExchangeLogDataSet();
-			ExchangeLogDataSet.ExchangeLogRow row = exchangeLog.Items.NewLogRow();
-			row.Id = Guid.NewGuid();
-			row.SetResultNull();
-			row.LogFilePath = logFilePath;
-			row.SetFinishDateNull();
-			row.StartDate = specifiedDateTime;
-			row.UserId = this._settings.UserId;
-			row.IsAutomatic = this._settings.IsAutomatic;
-			exchangeLog.Items.AddLogRow(row);
-			ControlRecordStore.InsertRecords(exchangeLog, (IDbConnection)null);
-			return row.Id;
+			DataExchangeLogDS exchangeLog = new DataExchangeLogDS();
+			DataExchangeLogDS.DataExchangeLogRow row = exchangeLog.DataExchangeLog.NewDataExchangeLogRow();
+			row.data_exchange_log_id = Guid.NewGuid();
+			row.SetdescriptionNull();
+			row.filepath = logFilePath;
+			row.Setfinish_dateNull();
+			row.start_date = specifiedDateTime;
+			row.user_id = this._settings.UserId;
+			row.is_started_by_timer = this._settings.IsAutomatic;
+			exchangeLog.DataExchangeLog.AddDataExchangeLogRow(row);
+			DataExchangeLogBO.Insert(exchangeLog, null);
+			return row.data_exchange_log_id;
 		}
 
 		private void CompleteExchangeLog(DateTime specifiedDateTime, string result)
 		{
-			ExchangeLogDataSet exchangeLog = ControlRecordStore.LoadByGuid(this._exchangeLogId);
-			if (exchangeLog.Items.Count == 0)
+			DataExchangeLogDS exchangeLog = DataExchangeLogBO.GetById(this._exchangeLogId);
+			if (exchangeLog.DataExchangeLog.Count == 0)
 			{
 				throw new ArgumentException(StringTable.LocalText530());
 			}
-			exchangeLog.Items[0].Result = result;
-			exchangeLog.Items[0].FinishDate = specifiedDateTime;
-			ControlRecordStore.SaveChanges(exchangeLog);
+			exchangeLog.DataExchangeLog[0].description = result;
+			exchangeLog.DataExchangeLog[0].finish_date = specifiedDateTime;
+			DataExchangeLogBO.Update(exchangeLog);
 		}
 
 		private string BuildLogFileName(DateTime specifiedDateTime, string userLogFolder)
@@ -2572,15 +2575,15 @@ namespace Api
 			return string.Format(StringTable.LocalText532(), text, text2, userLogFolder);
 		}
 
-		private void FillProcedureType(ManagerProcedureDataSet procedureData, DataTransferProcedureInfo procInfo)
+		private void FillProcedureType(ManagerProcedureDS procedureData, DataTransferProcedureInfo procInfo)
 		{
-			if (procedureData.Items.Count > 0)
+			if (procedureData.ManagerProcedure.Count > 0)
 			{
-				RecordSet2 procedureTypes = RecordQueries.LoadByIdInTransaction(procedureData.Items[0].ProcedureTypeId, (IDbTransaction)null, (IDbConnection)null);
-				if (procedureTypes.Items.Count > 0)
+				ProcedureDS procedureTypes = ProcedureBO.GetById(procedureData.ManagerProcedure[0].procedure_id, (IDbTransaction)null, (IDbConnection)null);
+				if (procedureTypes.Procedure.Count > 0)
 				{
-					procInfo.ProcedureId = procedureTypes.Items[0].Id;
-					procInfo.ProcType = procedureTypes.Items[0].ProcType;
+					procInfo.ProcedureId = procedureTypes.Procedure[0].procedure_id;
+					procInfo.ProcType = procedureTypes.Procedure[0].shortname;
 				}
 			}
 		}
@@ -2606,7 +2609,7 @@ namespace Api
 				{
 					stringBuilder.Append(StringTable.LocalText487());
 				}
-				string text = TextUtils.SelectPluralForm(this._importedAppointmentsCount, StringTable.LocalText534(), StringTable.LocalText535(), StringTable.LocalText536());
+				string text = StringUtils.GetWordEnding(this._importedAppointmentsCount, StringTable.LocalText534(), StringTable.LocalText535(), StringTable.LocalText536());
 				stringBuilder.AppendFormat(StringTable.LocalText537(), this._importedAppointmentsCount, text);
 			}
 			if (this._postedEntriesCount > 0)
@@ -2615,7 +2618,7 @@ namespace Api
 				{
 					stringBuilder.Append(StringTable.LocalText487());
 				}
-				string text2 = TextUtils.SelectPluralForm(this._postedEntriesCount, StringTable.LocalText81(), StringTable.LocalText538(), StringTable.LocalText539());
+				string text2 = StringUtils.GetWordEnding(this._postedEntriesCount, StringTable.LocalText81(), StringTable.LocalText538(), StringTable.LocalText539());
 				stringBuilder.AppendFormat(StringTable.LocalText540(), this._postedEntriesCount, text2);
 			}
 			if (stringBuilder.Length > 0)
@@ -2630,7 +2633,7 @@ namespace Api
 		{
 			try
 			{
-				List<GARTARO.Domain.CourtDocInfo> list = CourtDocRepository.LoadDocumentList(procedureId, true);
+				List<GARTARO.Domain.CourtDocInfo> list = CourtDocumentsBO.GetCourtDocList(procedureId, true);
 				foreach (GARTARO.Domain.CourtDocInfo item in list)
 				{
 					DateTime publishDate = item.PublishDate;

@@ -14,6 +14,8 @@ namespace Api
     using log4net.Layout;
     using Newtonsoft.Json;
     using OBVEVO.DataExchange;
+    using OBVEVO.Data;
+    using OBVEVO.Data.BO;
     using System;
     using System.Collections.Generic;
     using System.Data;
@@ -201,20 +203,20 @@ namespace Api
             // Must follow ConnectToDatabase, since the description is read from application
             // settings. TransferSettings must be non-null here, meaning the settings-file argument
             // is required.
-            ReportUploader.GetInstance().Configure(transferSettings.TransferSettings.AMAVersion, transferSettings.TransferSettings.ContractNumber, AppSettings2.GetSettingValue(StringTable.e(), null));
+            ReportUploader.GetInstance().Configure(transferSettings.TransferSettings.AMAVersion, transferSettings.TransferSettings.ContractNumber, SystemBO.GetSystemTableValue(StringTable.e(), null));
             // The user id comes from the settings file; when no row is found no current user is
             // set and the exchange still starts.
-            QueryResult users = RecordCommands.LoadById(transferSettings.TransferSettings.UserId);
-            if (users.Rows.Count > 0)
+            UserDS users = UserBO.GetById(transferSettings.TransferSettings.UserId);
+            if (users.User.Count > 0)
             {
-                ChangeTracker.SetCurrentUser(new User
+                AccessInspector.Initialise(new User
                 {
-                    AccessLevel = users.Rows[0].AccessLevel,
-                    FullName = users.Rows[0].FullName,
-                    Id = users.Rows[0].Id,
-                    Login = users.Rows[0].Login,
-                    Password = users.Rows[0].Password,
-                    Position = users.Rows[0].Position
+                    AccessLevel = users.User[0].accesslevel,
+                    FullName = users.User[0].fullname,
+                    Id = users.User[0].user_id,
+                    Login = users.User[0].login,
+                    Password = users.User[0].password,
+                    Position = users.User[0].position
                 });
             }
             // Handlers are attached before StartSync so no message or completion event is missed.
@@ -222,8 +224,8 @@ namespace Api
             manager.IsAutomatic = true;
             // Stored statically so the console-input thread can send it a cancel request.
             solver = manager;
-            manager.InfoMessage += WriteConsoleMessage;
-            manager.ErrorMessage += WriteConsoleError;
+            manager.InfoLogged += WriteConsoleMessage;
+            manager.DebugLogged += WriteConsoleError;
             manager.Completed += OnExchangeCompleted;
             // Must be created before StartSync, since OnExchangeCompleted may set it as soon as
             // the exchange finishes.
@@ -236,12 +238,12 @@ namespace Api
             // is the only possible result.
             if (WaitHandle.WaitAny(new WaitHandle[] { cancelEvent }) == 0)
             {
-                manager.InfoMessage -= WriteConsoleMessage;
-                manager.ErrorMessage -= WriteConsoleError;
-                if (closeConnection && DbConnectionManager.Connection != null && DbConnectionManager.Connection.State == ConnectionState.Open)
+                manager.InfoLogged -= WriteConsoleMessage;
+                manager.DebugLogged -= WriteConsoleError;
+                if (closeConnection && DB.g_Connection != null && DB.g_Connection.State == ConnectionState.Open)
                 {
-                    DbConnectionManager.Connection.Close();
-                    DbConnectionManager.Connection.Dispose();
+                    DB.g_Connection.Close();
+                    DB.g_Connection.Dispose();
                     // Forces collection after disposing the connection.
                     GC.Collect();
                 }
@@ -388,7 +390,7 @@ namespace Api
             try
             {
                 // создаем объект соединения и открываем его
-                (DbConnectionManager.Connection = DbConnectionManager.CreateConfiguredConnection()).Open();
+                (DB.g_Connection = DB.GetConnectionByConfig()).Open();
             }
             catch (Exception exc)
             {
