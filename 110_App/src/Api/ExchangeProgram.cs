@@ -390,7 +390,7 @@ namespace Api
             try
             {
                 // создаем объект соединения и открываем его
-                (DB.g_Connection = DB.GetConnectionByConfig()).Open();
+                (DB.g_Connection = DbConnectionManager.CreateConfiguredConnection()).Open();
             }
             catch (Exception exc)
             {
