@@ -59,7 +59,7 @@ Partial Public MustInherit Class BaseGenerator
     ''' </summary>
     Public Shared Function GetCreditorName(ByVal contact_id As Guid, Optional with_addr_lbl As Boolean = True, Optional name_only As Boolean = False) As String
         Dim result As New StringBuilder
-        Dim ds As ContactDS = BO.ContactBO.GetById(contact_id, Nothing, Nothing)
+        Dim ds As ContactDS = Data.BO.ContactBO.GetById(contact_id, Nothing, Nothing)
         ' An unknown contact gives an empty string, not an exception.
         If ds.Contact.Count = 0 Then Return String.Empty
         With ds.Contact(0)
@@ -162,18 +162,18 @@ Partial Public MustInherit Class BaseGenerator
     ''' <returns></returns>
     Public Function GetCreditorClaims(ByVal contactId As Guid) As String
         Dim result As New StringBuilder
-        Dim dsManagerProcedure = BO.ManagerProcedureBO.GetByManProcId(ManProcID)
+        Dim dsManagerProcedure = Data.BO.ManagerProcedureBO.GetByManProcId(ManProcID)
         Dim procedure_template As String = ProcedureManagerTitle.ToLower
 
         ' ManProcID must resolve to at least one procedure row here. The manager's last name,
         ' empty when the contact is absent, fills the recipient slot in every sentence.
-        Dim dsContactManager As ContactDS = BO.ContactBO.GetById(dsManagerProcedure.ManagerProcedure(0).contact_id, Nothing, Nothing)
+        Dim dsContactManager As ContactDS = Data.BO.ContactBO.GetById(dsManagerProcedure.ManagerProcedure(0).contact_id, Nothing, Nothing)
         Dim lastname_in As String = String.Empty
         If dsContactManager.Contact.Count > 0 Then
             lastname_in = dsContactManager.Contact(0).lastname
         End If
 
-        Dim ds As ContactDS = BO.ContactBO.GetById(contactId, Nothing, Nothing)
+        Dim ds As ContactDS = Data.BO.ContactBO.GetById(contactId, Nothing, Nothing)
 
         ' Documents whose id converts from one of the listed numbers end the receipt sentence
         ' with the phrase about supporting documents. All others end with a bare period.
@@ -201,7 +201,7 @@ Partial Public MustInherit Class BaseGenerator
             End If
             If dsManagerProcedure.ManagerProcedure.Count > 0 Then
                 Dim claims As New CreditorRegistryDS
-                BO.CreditorClaimBO.GetAllClaimsByCreditorID(ManProcID, contactId, claims)
+                Data.BO.CreditorClaimBO.GetAllClaimsByCreditorID(ManProcID, contactId, claims)
                 If claims.CreditorClaim.Count > 0 Then
                     For Each claim In claims.CreditorClaim
                         If claim._queue = 50 Then Continue For 'не выводим требования текстом
@@ -225,7 +225,7 @@ Partial Public MustInherit Class BaseGenerator
                                 queue_as_text = "во вторую"
                             Case 3
                                 'признак строителя требований ДДУ
-                                If BO.DeptorBO.IsBuilder(Me.DeptorID, Nothing) Then
+                                If Data.BO.DeptorBO.IsBuilder(Me.DeptorID, Nothing) Then
                                     ' Queue 3 is printed as the fourth queue when the debtor
                                     ' is a builder. Queue 10 is always printed as the third.
                                     queue_as_text = "в четвёртую"
@@ -308,8 +308,8 @@ Partial Public MustInherit Class BaseGenerator
         ' Result is the claimed sum minus the paid sum, with identical filters on both calls.
         ' For example, 150000 claimed and 50000 paid give 100000. If the two argument lists
         ' drift apart, the difference mixes different claim sets.
-        Return BO.CreditorClaimBO.GetTotalClaimSumByCreditor(ManProcID, contact_id, 3, bydate, 4, 0) _
-               - BO.CreditorClaimHistoryBO.GetTotalPaidSumByCreditorID(ManProcID, contact_id, 3, bydate, 4, 0)
+        Return Data.BO.CreditorClaimBO.GetTotalClaimSumByCreditor(ManProcID, contact_id, 3, bydate, 4, 0) _
+               - Data.BO.CreditorClaimHistoryBO.GetTotalPaidSumByCreditorID(ManProcID, contact_id, 3, bydate, 4, 0)
     End Function
 
     Protected Function GetRemainsListCount() As String
@@ -578,7 +578,7 @@ Partial Public MustInherit Class BaseGenerator
         End If
         ' The unpaid balance is appended whatever flags are set, so this part never returns an
         ' empty string.
-        Dim sum As Double = BO.DeptorDebtsBO.GetCurrentSumm(debtRow)
+        Dim sum As Double = Data.BO.DeptorDebtsBO.GetCurrentSumm(debtRow)
         info = String.Format("{0}, сумма непогашенной задолженности {1} рублей.", info, sum)
         Return info
     End Function

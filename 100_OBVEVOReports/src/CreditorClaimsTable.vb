@@ -100,7 +100,7 @@ Public Class CreditorClaimsTable
         End If
         'заполняем историю
         Dim creditorRegistryHistoryDS As New CreditorRegistryDS
-        BO.CreditorClaimHistoryBO.GetList(manprocId, creditorRegistryHistoryDS, Nothing)
+        Data.BO.CreditorClaimHistoryBO.GetList(manprocId, creditorRegistryHistoryDS, Nothing)
         Dim creditorClaimHistoryList = New List(Of CreditorRegistryDS.CreditorClaimHistoryRow)
 
         'выставляем флаг подтвержденности расходной операции на истории

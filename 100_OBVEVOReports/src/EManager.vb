@@ -35,7 +35,7 @@ Public Class EManagerPassport
     Protected Overrides Sub _Eval(ByVal context As Object)
         ' The context must be a DocumentGenerator or the cast throws. With no manager row,
         ' none of the attributes is assigned.
-        Dim manager As ManagerDS.ManagerRow = BO.ManagerBO.GetById(CType(context, DocumentGenerator).ManagerID).Manager.FirstOrDefault()
+        Dim manager As ManagerDS.ManagerRow = Data.BO.ManagerBO.GetById(CType(context, DocumentGenerator).ManagerID).Manager.FirstOrDefault()
         If manager IsNot Nothing Then
             If Not manager.Ispassport_seriesNull Then passportSeries.Value = manager.passport_series
             If Not manager.Ispassport_numberNull Then passportNumber.Value = manager.passport_number
@@ -319,7 +319,7 @@ Public Class EManager
         ' read. Without it the facsimile is always blanked.
         Dim managerSignExists = docGen.Params.FirstOrDefault(Function(p) p.dataname = "manager_sign_custom")
         If managerSignExists IsNot Nothing Then
-            Dim manager = BO.ManagerBO.GetById(docGen.ManagerID).Manager.FirstOrDefault()
+            Dim manager = Data.BO.ManagerBO.GetById(docGen.ManagerID).Manager.FirstOrDefault()
             If manager IsNot Nothing AndAlso Not manager.Issign_imageNull Then
                 ' Image.FromStream needs its stream open for as long as the image is used, so
                 ' this MemoryStream must not be disposed before DrawImage below. Raster data

@@ -170,8 +170,8 @@ Public Class ERegistryCurrent
 				currdebtsum = currdebtsum + r.claim_sum
 
 				Dim dshistory = New CreditorRegistryDS()
-				BO.CreditorClaimHistoryBO.GetListByClaimID(r.claim_id, registryCurrentContext.DateFinish, dshistory, Nothing)
-				BO.CreditorClaimHistoryBO.FillOutcomeIsConfirmed(dshistory)
+				Data.BO.CreditorClaimHistoryBO.GetListByClaimID(r.claim_id, registryCurrentContext.DateFinish, dshistory, Nothing)
+				Data.BO.CreditorClaimHistoryBO.FillOutcomeIsConfirmed(dshistory)
 				'расчет
 				If dshistory.CreditorClaimHistory.Any() Then
 					' The loop runs backwards so that removing a row does not shift the rows still
@@ -269,8 +269,8 @@ Public Class ERegistryCurrent
 			Dim comment As New Text.StringBuilder
 			For Each subrow As CreditorRegistryDS.CreditorClaimRow In rowsbyperiod
 				Dim dshistory = New CreditorRegistryDS()
-				BO.CreditorClaimHistoryBO.GetListByClaimID(subrow.claim_id, registryCurrentContext.DateFinish, dshistory, Nothing)
-				BO.CreditorClaimHistoryBO.FillOutcomeIsConfirmed(dshistory)
+				Data.BO.CreditorClaimHistoryBO.GetListByClaimID(subrow.claim_id, registryCurrentContext.DateFinish, dshistory, Nothing)
+				Data.BO.CreditorClaimHistoryBO.FillOutcomeIsConfirmed(dshistory)
 				'расчет
 				For Each creditorClaimHistoryRow As CreditorRegistryDS.CreditorClaimHistoryRow In _
 					dshistory.CreditorClaimHistory.OrderBy(Function(w) w.date_paid)

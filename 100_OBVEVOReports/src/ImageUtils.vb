@@ -179,54 +179,54 @@ Public NotInheritable Class ImageUtils
         m_ChartControl.Settings.EnableAntialiasing = False
 
         Dim m_Font As New Font("Arial", 7.5!)
-        Dim m_Chart As Core.Chart = m_ChartControl.Charts(0)
+        Dim m_Chart As Xceed.Chart.Core.Chart = m_ChartControl.Charts(0)
         m_Chart.MarginMode = GraphicsCore.MarginMode.TopLeft
         ' With a_YMargin 10 the top margin is 5.
         m_Chart.Margins = New RectangleF(6, a_YMargin / 2, 88, 84)
 
         'Настройка осей графика
         'Ось Y, Величины
-        m_Chart.Axis(Core.StandardAxis.PrimaryY).Text.Font = m_Font
-        m_Chart.Axis(Core.StandardAxis.PrimaryY).SetMajorShowAtWall(Core.ChartWallType.Left, True)
+        m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryY).Text.Font = m_Font
+        m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryY).SetMajorShowAtWall(Xceed.Chart.Core.ChartWallType.Left, True)
 
         'Ось X, Даты
-        m_Chart.Axis(Core.StandardAxis.PrimaryX).Text.Font = m_Font
-        m_Chart.Axis(Core.StandardAxis.PrimaryX).SetMajorShowAtWall(Core.ChartWallType.Left, True)
+        m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryX).Text.Font = m_Font
+        m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryX).SetMajorShowAtWall(Xceed.Chart.Core.ChartWallType.Left, True)
         ' Automatic labels are off, so the dates added below are the only X labels.
-        m_Chart.Axis(Core.StandardAxis.PrimaryX).DimensionScale.AutoLabels = False
-        m_Chart.Axis(Core.StandardAxis.PrimaryX).SetPredefinedTextLayout(Core.PredefinedTextLayout.Angle90)
-        m_Chart.Axis(Core.StandardAxis.PrimaryX).DimensionScale.DisplayDataPointsBetweenTicks = False
+        m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryX).DimensionScale.AutoLabels = False
+        m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryX).SetPredefinedTextLayout(Xceed.Chart.Core.PredefinedTextLayout.Angle90)
+        m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryX).DimensionScale.DisplayDataPointsBetweenTicks = False
 
-        m_Chart.Axis(Core.StandardAxis.PrimaryZ).Visible = False
+        m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryZ).Visible = False
 
-        m_Chart.Walls.GetWall(Core.ChartWallType.Right).Visible = False
-        m_Chart.Walls.GetWall(Core.ChartWallType.Right).Width = 0
-        m_Chart.Walls.GetWall(Core.ChartWallType.Right).Border.Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Right).Visible = False
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Right).Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Right).Border.Width = 0
 
-        m_Chart.Walls.GetWall(Core.ChartWallType.Back).Visible = False
-        m_Chart.Walls.GetWall(Core.ChartWallType.Back).Width = 0
-        m_Chart.Walls.GetWall(Core.ChartWallType.Back).Border.Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Back).Visible = False
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Back).Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Back).Border.Width = 0
 
-        m_Chart.Walls.GetWall(Core.ChartWallType.Left).Visible = False
-        m_Chart.Walls.GetWall(Core.ChartWallType.Left).Width = 0
-        m_Chart.Walls.GetWall(Core.ChartWallType.Left).Border.Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Left).Visible = False
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Left).Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Left).Border.Width = 0
 
         m_Chart.View.SetPredefinedProjection(GraphicsCore.PredefinedProjection.Projection0)
 
         'Создание Обычного графика
-        Dim m_Series As Core.AreaSeries = DirectCast(m_Chart.Series.Add(Core.SeriesType.Area), Core.AreaSeries)
+        Dim m_Series As Xceed.Chart.Core.AreaSeries = DirectCast(m_Chart.Series.Add(Xceed.Chart.Core.SeriesType.Area), Xceed.Chart.Core.AreaSeries)
 
-        m_Series.Legend.Mode = Core.SeriesLegendMode.None
+        m_Series.Legend.Mode = Xceed.Chart.Core.SeriesLegendMode.None
 
         m_Series.AreaFillEffect.SetGradient(GraphicsCore.GradientStyle.Horizontal, GraphicsCore.GradientVariant.Variant1, Color.LightGray, Color.White)
         m_Series.AreaFillEffect.SetTransparencyPercent(50.0F)
 
-        m_Series.DataLabels.Mode = Core.DataLabelsMode.Every
+        m_Series.DataLabels.Mode = Xceed.Chart.Core.DataLabelsMode.Every
         m_Series.DataLabels.ArrowLength = 2
 
         m_Series.DataLabels.Text.Font = m_Font
         m_Series.Markers.Visible = True
-        m_Series.Markers.Style = Core.PointStyle.Donut
+        m_Series.Markers.Style = Xceed.Chart.Core.PointStyle.Donut
         m_Series.Markers.Height = 0.6F
         m_Series.Markers.Width = 0.6F
         m_Series.Markers.FillEffect.SetSolidColor(Color.LightGray)
@@ -258,7 +258,7 @@ Public NotInheritable Class ImageUtils
 
         For PointIndex = 0 To Data.Count - 1
             m_Series.Add(Data.Item(PointIndex).Value * ValueMultiplier)
-            m_Chart.Axis(Core.StandardAxis.PrimaryX).Labels.Add(Data.Item(PointIndex).Date.ToString("MM.yyyy"))
+            m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryX).Labels.Add(Data.Item(PointIndex).Date.ToString("MM.yyyy"))
         Next PointIndex
 
         ' The bitmap is 24 bpp with no alpha channel, so everything off the chart shows the
@@ -308,44 +308,44 @@ Public NotInheritable Class ImageUtils
         Dim m_Font As New Font("Arial", 7.5!)
 
         'Устанавливаем отриовку и вывод легенды
-        Dim m_Legend As New Core.Legend
+        Dim m_Legend As New Xceed.Chart.Core.Legend
         ' The legend that takes effect is the one Legends.Add returns. Its settings are
         ' applied below.
         m_Legend = m_ChartControl.Legends.Add()
-        m_Legend.SetPredefinedLegendStyle(Core.PredefinedLegendStyle.LabelPercent)
+        m_Legend.SetPredefinedLegendStyle(Xceed.Chart.Core.PredefinedLegendStyle.LabelPercent)
         m_Legend.Data.TextProps.Font = m_Font
-        m_Legend.Mode = Core.LegendMode.DataPoints
+        m_Legend.Mode = Xceed.Chart.Core.LegendMode.DataPoints
 
-        Dim m_Chart As New Core.Chart
+        Dim m_Chart As New Xceed.Chart.Core.Chart
         m_Chart = m_ChartControl.Charts(0)
         m_Chart.Margins = New RectangleF(27, 18, 50, 65)
 
-        m_Chart.Walls.GetWall(Core.ChartWallType.Right).Visible = False
-        m_Chart.Walls.GetWall(Core.ChartWallType.Right).Width = 0
-        m_Chart.Walls.GetWall(Core.ChartWallType.Right).Border.Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Right).Visible = False
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Right).Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Right).Border.Width = 0
 
-        m_Chart.Walls.GetWall(Core.ChartWallType.Back).Visible = False
-        m_Chart.Walls.GetWall(Core.ChartWallType.Back).Width = 0
-        m_Chart.Walls.GetWall(Core.ChartWallType.Back).Border.Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Back).Visible = False
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Back).Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Back).Border.Width = 0
 
-        m_Chart.Walls.GetWall(Core.ChartWallType.Left).Visible = False
-        m_Chart.Walls.GetWall(Core.ChartWallType.Left).Width = 0
-        m_Chart.Walls.GetWall(Core.ChartWallType.Left).Border.Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Left).Visible = False
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Left).Width = 0
+        m_Chart.Walls.GetWall(Xceed.Chart.Core.ChartWallType.Left).Border.Width = 0
 
         m_Chart.View.SetPredefinedProjection(GraphicsCore.PredefinedProjection.Projection0)
 
 
-        Dim m_Series As Core.PieSeries
-        m_Series = DirectCast(m_Chart.Series.Add(Core.SeriesType.Pie), Core.PieSeries)
+        Dim m_Series As Xceed.Chart.Core.PieSeries
+        m_Series = DirectCast(m_Chart.Series.Add(Xceed.Chart.Core.SeriesType.Pie), Xceed.Chart.Core.PieSeries)
         m_Series.PieBorder.Color = Color.Black
         m_Series.PieBorder.Width = 1
         ' Rotates the first, largest slice away from the 0 degree start.
         m_Series.BeginAngle = 50
-        m_Series.Appearance.FillMode = Core.AppearanceFillMode.DataPoint
+        m_Series.Appearance.FillMode = Xceed.Chart.Core.AppearanceFillMode.DataPoint
         m_Series.Legend.Format = "<percent> <label>"
-        m_Series.Legend.Mode = Core.SeriesLegendMode.None
-        m_Series.LabelMode = Core.PieLabelMode.DataPointLabel
-        m_Series.DataLabels.Mode = Core.DataLabelsMode.Every
+        m_Series.Legend.Mode = Xceed.Chart.Core.SeriesLegendMode.None
+        m_Series.LabelMode = Xceed.Chart.Core.PieLabelMode.DataPointLabel
+        m_Series.DataLabels.Mode = Xceed.Chart.Core.DataLabelsMode.Every
         m_Series.DataLabels.Format = "<percent> <label>"
         m_Series.DataLabels.Text.Font = m_Font
         m_Series.DataLabels.ArrowPointerLength = 2
@@ -437,7 +437,7 @@ Public NotInheritable Class ImageUtils
         'отключаем сглаживание
         m_ChartControl.Settings.EnableAntialiasing = False
 
-        Dim m_Chart As Core.Chart = m_ChartControl.Charts(0)
+        Dim m_Chart As Xceed.Chart.Core.Chart = m_ChartControl.Charts(0)
 
         ' All three amounts must be positive, and Receipts must differ from VariableCost
         ' because PointK divides by their difference. Otherwise the chart is hidden and only a
@@ -470,22 +470,22 @@ Public NotInheritable Class ImageUtils
                 MaxAxis = Math.Round((PointK * 1.1) / 1000) * 1000
             End If
             ' * Ось от выручки
-            SetValueAxis(m_Chart.Axis(Core.StandardAxis.PrimaryX), m_Font, PointK, MaxAxis)
+            SetValueAxis(m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryX), m_Font, PointK, MaxAxis)
 
             ' * Ось для Издержек
-            SetValueAxis(m_Chart.Axis(Core.StandardAxis.PrimaryY), m_Font, PointK, MaxAxis)
+            SetValueAxis(m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryY), m_Font, PointK, MaxAxis)
 
 
-            m_Chart.Axis(Core.StandardAxis.PrimaryZ).Visible = False
+            m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryZ).Visible = False
 
-            m_Chart.Axis(Core.StandardAxis.PrimaryX).SetPredefinedTextLayout(Core.PredefinedTextLayout.Angle90)
-            m_Chart.Axis(Core.StandardAxis.PrimaryX).ScaleMode = Core.AxisScaleMode.Linear
+            m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryX).SetPredefinedTextLayout(Xceed.Chart.Core.PredefinedTextLayout.Angle90)
+            m_Chart.Axis(Xceed.Chart.Core.StandardAxis.PrimaryX).ScaleMode = Xceed.Chart.Core.AxisScaleMode.Linear
 
 
             'Рисование точки К
-            Dim m_PointSeries As Core.PointSeries = DirectCast(m_Chart.Series.Add(Core.SeriesType.Point), Core.PointSeries)
-            m_PointSeries.Legend.Mode = Core.SeriesLegendMode.None
-            m_PointSeries.PointStyle = Core.PointStyle.Diamond
+            Dim m_PointSeries As Xceed.Chart.Core.PointSeries = DirectCast(m_Chart.Series.Add(Xceed.Chart.Core.SeriesType.Point), Xceed.Chart.Core.PointSeries)
+            m_PointSeries.Legend.Mode = Xceed.Chart.Core.SeriesLegendMode.None
+            m_PointSeries.PointStyle = Xceed.Chart.Core.PointStyle.Diamond
             m_PointSeries.PointFillEffect.SetSolidColor(Color.Black)
             m_PointSeries.Size = 1
             ' Both axes share the same range, so K sits on the revenue diagonal at (K, K).
@@ -547,9 +547,9 @@ Public NotInheritable Class ImageUtils
 
             DrawXceedLine(m_Chart, 0, 0, CrossFunction(Data, MaxAxis, False), MaxAxis)
 
-            Dim m_LineSeries As Core.LineSeries
-            m_LineSeries = DirectCast(m_Chart.Series.Add(Core.SeriesType.Line), Core.LineSeries)
-            m_LineSeries.Legend.Mode = Core.SeriesLegendMode.None
+            Dim m_LineSeries As Xceed.Chart.Core.LineSeries
+            m_LineSeries = DirectCast(m_Chart.Series.Add(Xceed.Chart.Core.SeriesType.Line), Xceed.Chart.Core.LineSeries)
+            m_LineSeries.Legend.Mode = Xceed.Chart.Core.SeriesLegendMode.None
             ' * сетка
             m_LineSeries.AddXYZ(PointK, 0, 0)
             ' Together with the points around it, this draws a guide from K on the cost axis
@@ -573,7 +573,7 @@ Public NotInheritable Class ImageUtils
     ''' <param name="pointK">Точка К пересечения прямых издержек и выручки</param>
     ''' <param name="maxAxis">Макс. значение выручки</param>
     ''' <param name="Data">структура с издержеками, выручкой и единицей измерения</param>
-    Public Shared Sub DrawXceedNote(ByVal m_Chart As Core.Chart, _
+    Public Shared Sub DrawXceedNote(ByVal m_Chart As Xceed.Chart.Core.Chart, _
         ByVal maxAxis As Double, _
         ByVal pointK As Double, _
         ByVal Data As CrossValue)
@@ -662,20 +662,20 @@ Public NotInheritable Class ImageUtils
     ''' <param name="y">Координата Y начала линии.</param>
     ''' <param name="x2">Координата X конца линии.</param>
     ''' <param name="y2">Координата Y конца линии.</param>
-    Public Shared Sub DrawXceedLine(ByVal m_Chart As Core.Chart, _
+    Public Shared Sub DrawXceedLine(ByVal m_Chart As Xceed.Chart.Core.Chart, _
         ByVal y As Double, _
         ByVal x As Double, _
         ByVal y2 As Double, _
         ByVal x2 As Double)
 
-        Dim m_LineSeries As Core.LineSeries
-        m_LineSeries = DirectCast(m_Chart.Series.Add(Core.SeriesType.Line), Core.LineSeries)
+        Dim m_LineSeries As Xceed.Chart.Core.LineSeries
+        m_LineSeries = DirectCast(m_Chart.Series.Add(Xceed.Chart.Core.SeriesType.Line), Xceed.Chart.Core.LineSeries)
         ' The first argument of each AddXYZ is the value (vertical) and the second is the
         ' X-value. UseXValues makes the chart place points by that X-value rather than by
         ' point index.
         m_LineSeries.AddXYZ(y, x, 0)
         m_LineSeries.AddXYZ(y2, x2, 0)
-        m_LineSeries.Legend.Mode = Core.SeriesLegendMode.None
+        m_LineSeries.Legend.Mode = Xceed.Chart.Core.SeriesLegendMode.None
         m_LineSeries.UseXValues = True
         m_LineSeries.DataLabels.Format = String.Empty
     End Sub
@@ -689,15 +689,15 @@ Public NotInheritable Class ImageUtils
     ''' <param name="y">Координата Y начала линии.</param>
     ''' <param name="textAlign">Выравнивание по горизонтали.</param>
     ''' <param name="text">Текст, который нужно добавить.</param>
-    Public Shared Sub DrawXceedNoteText(ByVal m_Chart As Core.Chart, _
+    Public Shared Sub DrawXceedNoteText(ByVal m_Chart As Xceed.Chart.Core.Chart, _
         ByVal x As Double, _
         ByVal y As Double, _
         ByVal textAlign As GraphicsCore.HorzAlign, _
         ByVal text As String)
-        Dim m_PointSeries As Core.PointSeries = DirectCast(m_Chart.Series.Add(Core.SeriesType.Point), Core.PointSeries)
+        Dim m_PointSeries As Xceed.Chart.Core.PointSeries = DirectCast(m_Chart.Series.Add(Xceed.Chart.Core.SeriesType.Point), Xceed.Chart.Core.PointSeries)
         m_PointSeries.AddPoint(y, x, 0, text)
-        m_PointSeries.Legend.Mode = Core.SeriesLegendMode.None
-        m_PointSeries.PointStyle = Core.PointStyle.Diamond
+        m_PointSeries.Legend.Mode = Xceed.Chart.Core.SeriesLegendMode.None
+        m_PointSeries.PointStyle = Xceed.Chart.Core.PointStyle.Diamond
         m_PointSeries.PointFillEffect.SetSolidColor(Color.Black)
         m_PointSeries.Size = 0
         m_PointSeries.UseXValues = True
@@ -719,12 +719,12 @@ Public NotInheritable Class ImageUtils
     ''' <param name="y">Координата Y начала линии.</param>
     ''' <param name="sizeArrow">Размер стрелки.</param>
     ''' <param name="isUpArrow">True, если стрелка должна указывать вверх.</param>
-    Public Shared Sub DrawXceedArrow(ByVal m_Chart As Core.Chart, _
+    Public Shared Sub DrawXceedArrow(ByVal m_Chart As Xceed.Chart.Core.Chart, _
         ByVal x As Double, _
         ByVal y As Double, _
         ByVal sizeArrow As Double, _
         ByVal isUpArrow As Boolean)
-        Dim m_ShapeSeries As Core.ShapeSeries = DirectCast(m_Chart.Series.Add(Core.SeriesType.Shape), Core.ShapeSeries)
+        Dim m_ShapeSeries As Xceed.Chart.Core.ShapeSeries = DirectCast(m_Chart.Series.Add(Xceed.Chart.Core.SeriesType.Shape), Xceed.Chart.Core.ShapeSeries)
         m_ShapeSeries.UseXValues = True
 
         ' Moves the shape half its size away from the point: down for an up arrow, up for a
@@ -732,9 +732,9 @@ Public NotInheritable Class ImageUtils
         y += IIf(isUpArrow, -sizeArrow / 2, sizeArrow / 2)
 
         m_ShapeSeries.AddShape(y, x, 0, sizeArrow, sizeArrow, 0)
-        m_ShapeSeries.ShapeStyle = CType(IIf(isUpArrow, Core.BarStyle.UpArrow, Core.BarStyle.DownArrow), Core.BarStyle)
+        m_ShapeSeries.ShapeStyle = CType(IIf(isUpArrow, Xceed.Chart.Core.BarStyle.UpArrow, Xceed.Chart.Core.BarStyle.DownArrow), Xceed.Chart.Core.BarStyle)
         m_ShapeSeries.ShapeFillEffect.SetSolidColor(Color.Black)
-        m_ShapeSeries.Legend.Mode = Core.SeriesLegendMode.None
+        m_ShapeSeries.Legend.Mode = Xceed.Chart.Core.SeriesLegendMode.None
         m_ShapeSeries.DataLabels.Format = String.Empty
     End Sub
 
@@ -765,7 +765,7 @@ Public NotInheritable Class ImageUtils
     ''' <param name="areaTopBeginX">Верхняя точка по оси X начала заполняемой области.</param>
     ''' <param name="areaTopEndValue">Верхняя точка по уровню выручки конца заполняемой области.</param>
     ''' <param name="areaTopEndX">Верхняя точка по оси X конца заполняемой области.</param>
-    Public Shared Sub HatchedArea(ByVal m_Chart As Core.Chart, _
+    Public Shared Sub HatchedArea(ByVal m_Chart As Xceed.Chart.Core.Chart, _
         ByVal areaBottomBeginValue As Double, _
         ByVal areaBottomBeginX As Double, _
         ByVal areaBottomEndValue As Double, _
@@ -775,24 +775,24 @@ Public NotInheritable Class ImageUtils
         ByVal areaTopEndValue As Double, _
         ByVal areaTopEndX As Double)
 
-        Dim m_AreaSeries As Core.AreaSeries
-        m_AreaSeries = DirectCast(m_Chart.Series.Add(Core.SeriesType.Area), Core.AreaSeries)
-        m_AreaSeries.MultiAreaMode = Core.MultiAreaMode.Overlapped
-        m_AreaSeries.Legend.Mode = Core.SeriesLegendMode.None
+        Dim m_AreaSeries As Xceed.Chart.Core.AreaSeries
+        m_AreaSeries = DirectCast(m_Chart.Series.Add(Xceed.Chart.Core.SeriesType.Area), Xceed.Chart.Core.AreaSeries)
+        m_AreaSeries.MultiAreaMode = Xceed.Chart.Core.MultiAreaMode.Overlapped
+        m_AreaSeries.Legend.Mode = Xceed.Chart.Core.SeriesLegendMode.None
         m_AreaSeries.AreaFillEffect.SetTransparencyPercent(100)
         m_AreaSeries.DataLabels.Format = String.Empty
         m_AreaSeries.UseXValues = True
         m_AreaSeries.AddXY(areaBottomBeginValue, areaBottomBeginX)
         m_AreaSeries.AddXY(areaBottomEndValue, areaBottomEndX)
 
-        Dim m_AreaSeries2 As Core.AreaSeries
-        m_AreaSeries2 = DirectCast(m_Chart.Series.Add(Core.SeriesType.Area), Core.AreaSeries)
+        Dim m_AreaSeries2 As Xceed.Chart.Core.AreaSeries
+        m_AreaSeries2 = DirectCast(m_Chart.Series.Add(Xceed.Chart.Core.SeriesType.Area), Xceed.Chart.Core.AreaSeries)
         ' In Stacked mode the values of this series are heights above the Overlapped series
         ' added just before it, not absolute levels. The base must therefore be added first
         ' and the band second. For the loss area, the band is ConstantCost high at X 0 and 0
         ' high at X = K. Its top edge then follows the total cost line from FC up to K.
-        m_AreaSeries2.MultiAreaMode = Core.MultiAreaMode.Stacked
-        m_AreaSeries2.Legend.Mode = Core.SeriesLegendMode.None
+        m_AreaSeries2.MultiAreaMode = Xceed.Chart.Core.MultiAreaMode.Stacked
+        m_AreaSeries2.Legend.Mode = Xceed.Chart.Core.SeriesLegendMode.None
         m_AreaSeries2.AreaFillEffect.SetPattern(HatchStyle.DarkUpwardDiagonal, Color.White, Color.Black)
         m_AreaSeries2.DataLabels.Format = String.Empty
         m_AreaSeries2.UseXValues = True
@@ -808,15 +808,15 @@ Public NotInheritable Class ImageUtils
     ''' <param name="LabelFont">Шрифт надписи на оси</param>
     ''' <param name="pointK">Точка К пересечения прямых издержек и выручки</param>
     ''' <param name="maxAxis">Макс. значение выручки</param>
-    Public Shared Sub SetValueAxis(ByVal m_Axis As Core.Axis, _
+    Public Shared Sub SetValueAxis(ByVal m_Axis As Xceed.Chart.Core.Axis, _
         ByVal LabelFont As Font, _
         ByVal pointK As Double, _
         ByVal maxAxis As Double)
         m_Axis.Text.Font = LabelFont
-        m_Axis.SetMajorShowAtWall(Core.ChartWallType.Left, True)
+        m_Axis.SetMajorShowAtWall(Xceed.Chart.Core.ChartWallType.Left, True)
 
         ' * Очищаем все деления
-        m_Axis.NumericScale.MajorTickMode = Core.MajorTickModeNumeric.ExplicitValues
+        m_Axis.NumericScale.MajorTickMode = Xceed.Chart.Core.MajorTickModeNumeric.ExplicitValues
         m_Axis.MajorTicks.Clear()
 
         ' * Рисуется 5 делений оси

@@ -44,9 +44,9 @@ Public Class InvestmentsFinancialTable
         ' headerTexts.
         _dt.Columns = 8
 
-        BO.ItemListBO.GetItemList(_manProcId)
+        Data.BO.ItemListBO.GetItemList(_manProcId)
 
-        Dim ll = BO.ItemListBO.GetItemList(_manProcId).ItemList
+        Dim ll = Data.BO.ItemListBO.GetItemList(_manProcId).ItemList
         ' Keeps only items in the Investments or Shares group that are both available and on
         ' the balance sheet.
         Dim invList As List(Of ItemListDS.ItemListRow) = ll.ToList().Where(Function(x) (x.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.LongInvestments) OrElse

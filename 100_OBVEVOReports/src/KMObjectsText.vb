@@ -26,7 +26,7 @@ Public Class KMObjectsText
     ''' Writes nothing, not even the heading, when there are no receivables.
     ''' </summary>
     Private Sub WriteDebitorDebt(ByVal writer As TextWriter, manProcId As Guid)
-        Dim ds As DeptorsDebtDS = BO.DeptorDebtsBO.GetByManProcId(manProcId, Nothing, Nothing)
+        Dim ds As DeptorsDebtDS = Data.BO.DeptorDebtsBO.GetByManProcId(manProcId, Nothing, Nothing)
 
         If ds.DeptorsDebt.Any() Then
             writer.WriteLine("    <div>Дебиторская задолженность:</div>")
@@ -61,7 +61,7 @@ Public Class KMObjectsText
 
         Dim DS As ItemListDS = Nothing
         Try
-            DS = BO.ItemListBO.GetByGroup(manProcId, groupId)
+            DS = Data.BO.ItemListBO.GetByGroup(manProcId, groupId)
         Catch ex As Exception
             log.Error($"Произошла ошибка при загрузке объектов КМ для параметра надстройки Word по идентификатору группы: {groupId}.")
 
@@ -91,7 +91,7 @@ Public Class KMObjectsText
 
                             bankInfo.BankAccount = deptorAccountRow.account
 
-                            Dim contactDS As ContactDS = BO.ContactBO.GetById(deptorAccountRow.account_contact_id, Nothing, Nothing)
+                            Dim contactDS As ContactDS = Data.BO.ContactBO.GetById(deptorAccountRow.account_contact_id, Nothing, Nothing)
                             If contactDS.Contact.Count > 0 Then
                                 ' The bank's display name comes from the contact's lastname
                                 ' field.
@@ -143,7 +143,7 @@ Public Class KMObjectsText
             Dim DS As ItemListDS = Nothing
 
             Try
-                DS = BO.ItemListBO.GetByGroup(manProcId, groupId)
+                DS = Data.BO.ItemListBO.GetByGroup(manProcId, groupId)
             Catch ex As Exception
                 log.Error($"Произошла ошибка при загрузке объектов КМ для параметра надстройки Word по идентификатору группы: {groupId}.")
 
@@ -193,7 +193,7 @@ Public Class KMObjectsText
         Dim DS As ItemListDS = Nothing
 
         Try
-            DS = BO.ItemListBO.GetByGroup(manProcId, groupId)
+            DS = Data.BO.ItemListBO.GetByGroup(manProcId, groupId)
         Catch ex As Exception
             log.Error($"Произошла ошибка при загрузке объектов КМ для параметра надстройки Word по идентификатору группы: {groupId}.")
 

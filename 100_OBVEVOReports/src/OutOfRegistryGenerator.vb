@@ -104,7 +104,7 @@ Public Class OutOfRegistryGenerator
 				value = creditorTypeRef
 			Case "REGISTRYNEW.IS_BUILDINGS"
 				'признак, является ли должник строительной организацией
-				value &= BO.DeptorBO.IsBuilder(DeptorID, Nothing)
+				value &= Data.BO.DeptorBO.IsBuilder(DeptorID, Nothing)
 			Case "REGISTRY.SHOWQUEUE"
 				' queueFlags is a bit set of the constants above. For example, 5 emits queue1
 				' and queue3.
@@ -121,7 +121,7 @@ Public Class OutOfRegistryGenerator
 					value &= "<queue4/>"
 				End If
 				' The B queue is listed only for builder debtors, even when its flag is set.
-				If (queueFlags And QueueB) <> 0 AndAlso BO.DeptorBO.IsBuilder(DeptorID, Nothing) Then
+				If (queueFlags And QueueB) <> 0 AndAlso Data.BO.DeptorBO.IsBuilder(DeptorID, Nothing) Then
 					value &= "<queueB/>"
 				End If
 			Case "REGISTRYNEW.LINK"
@@ -203,7 +203,7 @@ Public Class OutOfRegistryGenerator
 			Dim managerProcedures As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow = Data.BO.ManagerProcedureBO.GetById(manager_id, procedure_id, deptor_id).ManagerProcedure(0)
 			' These are loaded once for all creditors rather than per row.
 			Dim creditorClaims As OBVEVO.Data.CreditorRegistryDS = Data.BO.CreditorClaimBO.GetAllByManProcId(managerProcedures.manproc_id, False, Nothing)
-			Dim defaultReason As String = BO.ManagerBO.GetManagerName(managerProcedures.manager_id, True, Nothing, False, Nothing)
+			Dim defaultReason As String = Data.BO.ManagerBO.GetManagerName(managerProcedures.manager_id, True, Nothing, False, Nothing)
 			For Each creditorRow As OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow In creditors
 				sb.Append("<row>")
 				If Not creditorRow.Isnumber_lineNull() Then
@@ -586,28 +586,28 @@ Public Class OutOfRegistryGenerator
 				part = 1
 			Case "REGISTRYNEW.THIRDQUEUECLAIMP1", "REGISTRYNEW.THIRDQUEUECLAIMHISTP1"
 				queue = 43
-				part = BO.CreditorClaimBO.ConvertClaimPart(queue, 1)
+				part = Data.BO.CreditorClaimBO.ConvertClaimPart(queue, 1)
 			Case "REGISTRYNEW.THIRDQUEUECLAIMP2", "REGISTRYNEW.THIRDQUEUECLAIMHISTP2"
 				queue = 43
-				part = BO.CreditorClaimBO.ConvertClaimPart(queue, 2)
+				part = Data.BO.CreditorClaimBO.ConvertClaimPart(queue, 2)
 			Case "REGISTRYNEW.THIRDQUEUECLAIMP3", "REGISTRYNEW.THIRDQUEUECLAIMHISTP3"
 				queue = 43
-				part = BO.CreditorClaimBO.ConvertClaimPart(queue, 3)
+				part = Data.BO.CreditorClaimBO.ConvertClaimPart(queue, 3)
 			Case "REGISTRYNEW.THIRDQUEUECLAIMP4", "REGISTRYNEW.THIRDQUEUECLAIMHISTP4"
 				queue = 43
-				part = BO.CreditorClaimBO.ConvertClaimPart(queue, 4)
+				part = Data.BO.CreditorClaimBO.ConvertClaimPart(queue, 4)
 			Case "REGISTRYNEW.BQUEUECLAIMP1", "REGISTRYNEW.BQUEUECLAIMHISTP1"
 				queue = 44
-				part = BO.CreditorClaimBO.ConvertClaimPart(queue, 1)
+				part = Data.BO.CreditorClaimBO.ConvertClaimPart(queue, 1)
 			Case "REGISTRYNEW.BQUEUECLAIMP2", "REGISTRYNEW.BQUEUECLAIMHISTP2"
 				queue = 44
-				part = BO.CreditorClaimBO.ConvertClaimPart(queue, 2)
+				part = Data.BO.CreditorClaimBO.ConvertClaimPart(queue, 2)
 			Case "REGISTRYNEW.BQUEUECLAIMP3", "REGISTRYNEW.BQUEUECLAIMHISTP3"
 				queue = 44
-				part = BO.CreditorClaimBO.ConvertClaimPart(queue, 3)
+				part = Data.BO.CreditorClaimBO.ConvertClaimPart(queue, 3)
 			Case "REGISTRYNEW.BQUEUECLAIMP4", "REGISTRYNEW.BQUEUECLAIMHISTP4"
 				queue = 44
-				part = BO.CreditorClaimBO.ConvertClaimPart(queue, 4)
+				part = Data.BO.CreditorClaimBO.ConvertClaimPart(queue, 4)
 		End Select
 	End Sub
 
@@ -672,7 +672,7 @@ Public Class OutOfRegistryGenerator
 		totalSumClaim = calculator.TotalSumClaim(queue, part, dateRegistry, False)
 		totalSumPaid = calculator.TotalSumPaid(queue, part, dateRegistry, False)
 
-		Dim partToQueue = BO.CreditorClaimBO.ConvertClaimPart(queue, part)
+		Dim partToQueue = Data.BO.CreditorClaimBO.ConvertClaimPart(queue, part)
 
 		' The list is fetched with the converted part, then kept only where the row's own
 		' queue and part equal the unconverted pair.

@@ -117,7 +117,7 @@ Public Class PersonalItemTable
 
         ' All items are loaded and sorted into per-category lists once. Both table builders
         ' read only these lists.
-        Dim tbl As ItemListDS = BO.ItemListBO.GetItemListForIG(Me._manProcID)
+        Dim tbl As ItemListDS = Data.BO.ItemListBO.GetItemListForIG(Me._manProcID)
         Call CreateDsForPersonTable(soilItems, houseItems, flatItems, garageItems, otherRealtyItems,
             carItems, truckItems, motorItems, agroItems, boatItems, aircraftItems, otherTransportItems,
             moneyAccountItems, moneyHomeItems, shareItems, securitiesItems,
@@ -150,7 +150,7 @@ Public Class PersonalItemTable
         ' def_nds must be built after the format string is chosen just above. It is the zero
         ' text that the final Replace puts in place of every dash cell.
         Dim def_nds As String = String.Format(_unitThousandFormatString, 0)
-        Dim groupDS As ItemGroupDS = BO.ItemGroupBO.GetCustomGroupForPhysicList()
+        Dim groupDS As ItemGroupDS = Data.BO.ItemGroupBO.GetCustomGroupForPhysicList()
 
         ' Realty items are split before either branch below runs, because the branches check
         ' the list counts to decide whether to print the section heading.
@@ -832,7 +832,7 @@ Public Class PersonalItemTable
         Dim exclusiveRightsItems As New List(Of Object)
         Dim customItems As New List(Of Object)
 
-        Dim tbl As ItemListDS = BO.ItemListBO.GetItemListForIG(Me._manProcID)
+        Dim tbl As ItemListDS = Data.BO.ItemListBO.GetItemListForIG(Me._manProcID)
         Call CreateDsForPersonTable(soilItems, houseItems, flatItems, garageItems, otherRealtyItems,
             carItems, truckItems, motorItems, agroItems, boatItems, aircraftItems, otherTransportItems,
             moneyAccountItems, moneyHomeItems, shareItems, securitiesItems,
@@ -853,7 +853,7 @@ Public Class PersonalItemTable
         End If
 
         ' The groups fix the order in which custom items print at the end.
-        Dim groupDS As ItemGroupDS = BO.ItemGroupBO.GetCustomGroupForPhysicList()
+        Dim groupDS As ItemGroupDS = Data.BO.ItemGroupBO.GetCustomGroupForPhysicList()
 
         AddItemListInTable(sb, counter, _allBalanceSum, soilItems)
         AddItemListInTable(sb, counter, _allBalanceSum, houseItems)

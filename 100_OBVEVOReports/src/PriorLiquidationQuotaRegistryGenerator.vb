@@ -135,9 +135,9 @@ Public Class PriorLiquidationQuotaRegistryGenerator
                 = RegistryFacade.GetCreditorRegistryListByQueue(New RegistryTotalsArgs(manager_id, procedure_id _
                     , deptor_id), rowsCount, queueClaimNumber, dateRegistry)
         If selectedCreditors.Count > 0 Then
-            Dim managerProcedureId As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetById(manager_id, procedure_id, deptor_id).ManagerProcedure(0)
-            Dim creditorsClaimsAll As CreditorRegistryDS = BO.CreditorClaimBO.GetAllByManProcId(managerProcedureId.manproc_id, False, Nothing)
-            Dim managerName As String = BO.ManagerBO.GetManagerName(managerProcedureId.manager_id, True, Nothing, False, Nothing)
+            Dim managerProcedureId As ManagerProcedureDS.ManagerProcedureRow = Data.BO.ManagerProcedureBO.GetById(manager_id, procedure_id, deptor_id).ManagerProcedure(0)
+            Dim creditorsClaimsAll As CreditorRegistryDS = Data.BO.CreditorClaimBO.GetAllByManProcId(managerProcedureId.manproc_id, False, Nothing)
+            Dim managerName As String = Data.BO.ManagerBO.GetManagerName(managerProcedureId.manager_id, True, Nothing, False, Nothing)
 
             For Each row As CreditorRegistryDS.CreditorRegistryRow In selectedCreditors
 
@@ -320,9 +320,9 @@ Public Class PriorLiquidationQuotaRegistryGenerator
                     ' A grouped claim is looked up by group id, which returns every row of the
                     ' group. The creditor reference then lists all of the group's creditors.
                     If r.Isclaim_group_idNull() Then
-                        BO.CreditorClaimBO.GetById(r.claim_ref_id, claiminfo, Nothing, Nothing)
+                        Data.BO.CreditorClaimBO.GetById(r.claim_ref_id, claiminfo, Nothing, Nothing)
                     Else
-                        claiminfo = BO.CreditorClaimBO.GetByClaimGroupId(r.claim_ref_id, Nothing)
+                        claiminfo = Data.BO.CreditorClaimBO.GetByClaimGroupId(r.claim_ref_id, Nothing)
                     End If
 
                     ' If the claim that interest was charged on is missing, the whole report

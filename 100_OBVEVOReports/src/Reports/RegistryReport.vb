@@ -39,12 +39,12 @@ Class RegistryReport
         Dim cr_ds As New CreditorRegistryDS
 
         ' Get history for all claims
-        BO.CreditorClaimHistoryBO.GetList(args.ManProcId, cr_ds, trans)
+        Data.BO.CreditorClaimHistoryBO.GetList(args.ManProcId, cr_ds, trans)
 
         Dim histories = New List(Of CreditorRegistryDS.CreditorClaimHistoryRow)
 
         If rootClaims.Any Then
-            Dim isBuilder = BO.DeptorBO.IsBuilder(args.DeptorId, trans)
+            Dim isBuilder = Data.BO.DeptorBO.IsBuilder(args.DeptorId, trans)
 
 
             For Each rootClaim In rootClaims
@@ -107,7 +107,7 @@ Class RegistryReport
                         ' hist_id.
                         If his.root_id = his.hist_id Then
                             Dim totlaCalculator = New RegistryTotalsCalculator(args)
-                            his.percent = totlaCalculator.CalcHistoryPercent(his, processTypeId, BO.CreditorClaimBO.RevertClaimPart(processTypeId, queueType))
+                            his.percent = totlaCalculator.CalcHistoryPercent(his, processTypeId, Data.BO.CreditorClaimBO.RevertClaimPart(processTypeId, queueType))
                         End If
                     End If
 
@@ -255,7 +255,7 @@ Class RegistryReport
                                       If Not claim.IsstatusNull() AndAlso claim.status = 1 Then
                                           ' For status 1 the paid sum as of now is used instead of
                                           ' claim_sum.
-                                          Return BO.CreditorClaimHistoryBO.GetSumPaid(claim.claim_id, DateTime.Now, claim.root_id, True)
+                                          Return Data.BO.CreditorClaimHistoryBO.GetSumPaid(claim.claim_id, DateTime.Now, claim.root_id, True)
                                       Else
                                           Return claim.claim_sum
                                       End If
@@ -268,7 +268,7 @@ Class RegistryReport
     Public Shared Function GetClaimSumPaid(claimId As Guid, date1 As Date, outcomes As IEnumerable(Of Outcome)) As Decimal
         Dim cr_ds As New CreditorRegistryDS
         ' claimId must exist, because row 0 is read without a check.
-        BO.CreditorClaimBO.GetById(claimId, cr_ds, Nothing, Nothing)
+        Data.BO.CreditorClaimBO.GetById(claimId, cr_ds, Nothing, Nothing)
         FillClaimSumPaid(cr_ds.CreditorClaim(0), date1, outcomes)
         Return cr_ds.CreditorClaim(0)._sum_paid
     End Function
@@ -315,7 +315,7 @@ Class RegistryReport
             claim._sum_paid += GetSumPaid(claimHistories, outcomes)
             If Not claim.Isclaim_group_idNull() Then
                 Dim group_ds As New CreditorRegistryDS
-                BO.CreditorClaimHistoryBO.GetListHistoryForGroupClaims(date1, group_ds, Nothing)
+                Data.BO.CreditorClaimHistoryBO.GetListHistoryForGroupClaims(date1, group_ds, Nothing)
                 ' Only the last action of each other claim in the same group counts. The claim's
                 ' own root is excluded because it was summed above.
                 claimHistories = group_ds.CreditorClaimHistory.Where(Function(h) h.Isnext_idNull() AndAlso h._claim_group_id = claim.claim_group_id AndAlso h.claim_id <> claim.root_id)

@@ -7,6 +7,19 @@ namespace OBVEVO.Reports.CS.ReportLib
 	{
 		AUTO,
 		USER,
-		INVISIBLE
+		INVISIBLE,
+		// The kinds the report elements of OBVEVO.Reports (100) name; the library treats them like AUTO.
+		None,
+		Simple,
+		Element,
+		Entry,
+		Def,
+		tag,
+		Block,
+		Body,
+		Group,
+		Grouping,
+		List,
+		Table
 	}
 }

@@ -1,0 +1,132 @@
+' The core of BaseGenerator that the first commit lacks (its identity, the progress events and the
+' overridable parameter hooks), written from the generators, GenerationBO and the programs that
+' drive them.
+Imports OBVEVO.Data
+
+''' <summary>Names the template field that could not be filled, as "datasource.dataname".</summary>
+Public Class ParameterNotFoundEventArgs
+    Inherits EventArgs
+
+    Public ReadOnly Name As String
+
+    Public Sub New(ByVal name As String)
+        Me.Name = name
+    End Sub
+End Class
+
+Public Delegate Sub ParameterNotFoundEventHandler(ByVal sender As Object, ByVal e As ParameterNotFoundEventArgs)
+
+''' <summary>The number of steps the generation will report.</summary>
+Public Class DocumentGeneratorInitEventArgs
+    Inherits EventArgs
+
+    Public ReadOnly Count As Integer
+
+    Public Sub New(ByVal count As Integer)
+        Me.Count = count
+    End Sub
+End Class
+
+Partial Public MustInherit Class BaseGenerator
+
+    Public Enum ImageGenerationLevel
+        None
+        All
+    End Enum
+
+    Public ProcedureID As Guid
+    Public AuthorID As Guid
+    Public ImageLevel As ImageGenerationLevel = ImageGenerationLevel.All
+    ''' <summary>The letter a mail-out document is generated for (EMailOut reads it).</summary>
+    Public MailOutRow As MailOutDS.MailOutRow
+    ''' <summary>The date the document speaks for; without it the report date is today.</summary>
+    Public DocumentOnDate As Date?
+    ''' <summary>The folder beside an HTML document that holds its pictures and footer.</summary>
+    Public SupportFolderName As String
+
+    Private _managerProcedureCache As ManagerProcedureDS
+    Private _itemListCache As ItemListDS
+    Private _deptorCache As DeptorDS
+    Private _deptorsDebtCache As DeptorsDebtDS
+
+    Public Event DocumentGeneratorInit As EventHandler(Of DocumentGeneratorInitEventArgs)
+    Public Event DocumentGeneratorStep As EventHandler
+    Public Event DocumentGeneratorFinish As EventHandler
+
+    Public Sub New(ByVal documentId As Guid, ByVal manProcId As Guid, ByVal managerId As Guid, ByVal deptorId As Guid, ByVal procedureId As Guid,
+                   ByVal includeHeaderParams As Boolean, ByVal documentOnDate As Date, ByVal isEditing As Boolean)
+        log = log4net.LogManager.GetLogger(Me.GetType())
+        Me.DocumentID = documentId
+        Me.ManProcID = manProcId
+        Me.ManagerID = managerId
+        Me.DeptorID = deptorId
+        Me.ProcedureID = procedureId
+        Me.IncludeHeaderParams = includeHeaderParams
+    End Sub
+
+    ''' <summary>The procedure of the document, read once.</summary>
+    Protected ReadOnly Property ManagerProcedureCache As ManagerProcedureDS
+        Get
+            If _managerProcedureCache Is Nothing Then _managerProcedureCache = Data.BO.ManagerProcedureBO.GetByManProcId(ManProcID)
+            Return _managerProcedureCache
+        End Get
+    End Property
+
+    ''' <summary>The estate items of the procedure, read once.</summary>
+    Protected ReadOnly Property ItemListCache As ItemListDS
+        Get
+            If _itemListCache Is Nothing Then _itemListCache = Data.BO.ItemListBO.GetList(ManProcID)
+            Return _itemListCache
+        End Get
+    End Property
+
+    ''' <summary>The debtor of the document, read once.</summary>
+    Public ReadOnly Property DeptorCache As DeptorDS
+        Get
+            If _deptorCache Is Nothing Then _deptorCache = Data.BO.DeptorBO.GetById(DeptorID)
+            Return _deptorCache
+        End Get
+    End Property
+
+    ''' <summary>The debts owed to the debtor in the procedure, read once.</summary>
+    Protected ReadOnly Property DeptorsDebtCache As DeptorsDebtDS
+        Get
+            If _deptorsDebtCache Is Nothing Then _deptorsDebtCache = Data.BO.DeptorDebtsBO.GetByManProcId(ManProcID)
+            Return _deptorsDebtCache
+        End Get
+    End Property
+
+    ''' <summary>The procedure row of the document; Nothing when the procedure is unknown.</summary>
+    Public Function GetFirstManagerProcedureRow() As ManagerProcedureDS.ManagerProcedureRow
+        If ManagerProcedureCache.ManagerProcedure.Count = 0 Then Return Nothing
+        Return ManagerProcedureCache.ManagerProcedure(0)
+    End Function
+
+    Protected Sub RaiseInitEvent(ByVal count As Integer)
+        RaiseEvent DocumentGeneratorInit(Me, New DocumentGeneratorInitEventArgs(count))
+    End Sub
+
+    Protected Sub RaiseStepEvent()
+        RaiseEvent DocumentGeneratorStep(Me, EventArgs.Empty)
+    End Sub
+
+    Protected Sub RaiseFinishEvent()
+        RaiseEvent DocumentGeneratorFinish(Me, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>A preconstructed parameter the generator does not know itself.</summary>
+    Protected Overridable Sub PreparePreconstructedParameterEx(ByVal ADocumentID As Guid, ByVal PreparedParameters As InternalDS.PropsDataTable, ByVal row As ParamsDS.ParamsRow)
+        RaiseEvent ParameterNotFound(Me, New ParameterNotFoundEventArgs(String.Concat(row.datasource, ".", row.dataname)))
+    End Sub
+
+    ''' <summary>A system parameter that depends on the kind of procedure.</summary>
+    Protected Overridable Sub PrepareSystemParameterEx(ByVal ADocumentID As Guid, ByVal PreparedParameters As InternalDS.PropsDataTable, ByVal row As ParamsDS.ParamsRow)
+        RaiseEvent ParameterNotFound(Me, New ParameterNotFoundEventArgs(String.Concat(row.datasource, ".", row.dataname)))
+    End Sub
+
+    ''' <summary>A table parameter whose datasource the shared lookup does not know.</summary>
+    Protected Overridable Sub PrepareTableParameterEx(ByVal ADocumentID As Guid, ByVal PreparedParameters As InternalDS.PropsDataTable, ByVal row As ParamsDS.ParamsRow)
+        RaiseEvent ParameterNotFound(Me, New ParameterNotFoundEventArgs(String.Concat(row.datasource, ".", row.dataname)))
+    End Sub
+
+End Class
