@@ -192,7 +192,7 @@ Partial Public MustInherit Class BaseGenerator
                 ' When sex is True the verb is "направил"; when False, "а" is added. The
                 ' genitive form below receives the negated flag.
                 cred_template = String.Format("{0} направил{1}", StringUtils.FullName(contact.firstname, contact.middlename, contact.lastname), IIf(contact.sex, "", "а"))
-                cred_template2 = Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(StringUtils.FullName(contact.firstname, contact.middlename, contact.lastname), Domain.Declension.Padezh.Roditelnyi, Not contact.sex)
+                cred_template2 = Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(StringUtils.FullName(contact.firstname, contact.middlename, contact.lastname), Domain.Declension.Padezh.Genitive, Not contact.sex)
             Else
                 ' For organisations, lastname holds the whole name and is used unchanged in
                 ' both sentences. Only persons are declined.

@@ -9,7 +9,7 @@ Partial Public MustInherit Class BaseGenerator
         ' The manager title is computed before the dict check because both branches insert it. It
         ' is the subject of the sentence "... направляет победителю торгов предложение", so its
         ' declension must fit that position.
-        Dim cont As String = OBVEVO.Data.ManagerProcedure.Controllers.ManagerTitleController.GetTitle(manager, Domain.Declension.Padezh.Imenit, False, False, True)
+        Dim cont As String = OBVEVO.Data.ManagerProcedure.Controllers.ManagerTitleController.GetTitle(manager, Domain.Declension.Padezh.Nominative, False, False, True)
 #Region "Опосиание"
         desce += "Предмет торгов: "
 

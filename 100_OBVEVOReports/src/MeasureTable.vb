@@ -318,7 +318,7 @@ Public Class MeasureTable
 					' debtor's short name plus the director's name when one is set. No type,
 					' or any other type, declines the sender into the nominative.
 					If outRow.Istype_requestNull Then
-						senderString = StringUtils.GetTextToPadezh(mailIn.sender, OBVEVO.Domain.Declension.Padezh.Именительный)
+						senderString = StringUtils.GetTextToPadezh(mailIn.sender, OBVEVO.Domain.Declension.Padezh.Nominative)
 					ElseIf outRow.type_request = OBVEVO.Data.DBCommon.DebtorNameRequestType.Bailiffs Then
 						senderString = debtorInfo.FullNameGenetive
 					ElseIf outRow.type_request = OBVEVO.Data.DBCommon.DebtorNameRequestType.Courts Then
@@ -326,10 +326,10 @@ Public Class MeasureTable
 						If Not String.IsNullOrEmpty(debtorInfo.DirectorFullName) Then
 							' The last argument is whether Morpher's analysis of the
 							' director's name gives a nonzero РодЧисло.
-							senderString = senderString & ", " & MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(debtorInfo.DirectorFullName, OBVEVO.Domain.Declension.Padezh.Именительный, New Склонятель().Проанализировать(debtorInfo.DirectorFullName).РодЧисло <> 0)
+							senderString = senderString & ", " & MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(debtorInfo.DirectorFullName, OBVEVO.Domain.Declension.Padezh.Nominative, New Склонятель().Проанализировать(debtorInfo.DirectorFullName).РодЧисло <> 0)
 						End If
 					Else
-						senderString = StringUtils.GetTextToPadezh(mailIn.sender, OBVEVO.Domain.Declension.Padezh.Именительный)
+						senderString = StringUtils.GetTextToPadezh(mailIn.sender, OBVEVO.Domain.Declension.Padezh.Nominative)
 					End If
 					If mailIn.Isreceipt_dateNull Then
 						' Without a receipt date, a non-empty report string is used as is,

@@ -1860,7 +1860,7 @@ Namespace BO
           ' For a natural person the footer uses the full name in the genitive case. For an
           ' organisation it uses the name as stored, trimmed.
           If DeptorBO.IsPhysical(deptor) Then
-            footerDeptor = DeclensionUtils.GetFullName(DebtorDeclension.GetNameDeclension(deptor, Nothing, Nothing), Domain.Declension.Padezh.Roditelny)
+            footerDeptor = DeclensionUtils.GetFullName(DebtorDeclension.GetNameDeclension(deptor, Nothing, Nothing), Domain.Declension.Padezh.Genitive)
           Else
             footerDeptor = deptor.name.Trim()
           End If
