@@ -48,6 +48,7 @@ Partial Public MustInherit Class BaseGenerator
     Private _itemListCache As ItemListDS
     Private _deptorCache As DeptorDS
     Private _deptorsDebtCache As DeptorsDebtDS
+    Private _accountCaches As New Dictionary(Of DBCommon.AccountTypeEnum, DeptorAccountDS)
 
     Public Event DocumentGeneratorInit As EventHandler(Of DocumentGeneratorInitEventArgs)
     Public Event DocumentGeneratorStep As EventHandler
@@ -95,6 +96,47 @@ Partial Public MustInherit Class BaseGenerator
             Return _deptorsDebtCache
         End Get
     End Property
+
+    ''' <summary>The debtor's account of one kind, read once per kind.</summary>
+    Private Function DeptorAccountCache(ByVal kind As DBCommon.AccountTypeEnum) As DeptorAccountDS
+        If Not _accountCaches.ContainsKey(kind) Then
+            _accountCaches(kind) = Data.BO.DeptorAccountBO.GetByDeptorIdAndAccountType(DeptorID, CInt(kind))
+        End If
+        Return _accountCaches(kind)
+    End Function
+
+    ''' <summary>The debtor's main account, where the receipts go.</summary>
+    Protected ReadOnly Property DeptorMakingsAccountCache As DeptorAccountDS
+        Get
+            Return DeptorAccountCache(DBCommon.AccountTypeEnum.Main)
+        End Get
+    End Property
+
+    ''' <summary>The debtor's account for the proceeds of pledged property.</summary>
+    Protected ReadOnly Property DebtorMortageAccountCache As DeptorAccountDS
+        Get
+            Return DeptorAccountCache(DBCommon.AccountTypeEnum.Pledge)
+        End Get
+    End Property
+
+    ''' <summary>The debtor's account for the confiscated building.</summary>
+    Protected ReadOnly Property DebtorConfiscatedBuildingAccountCache As DeptorAccountDS
+        Get
+            Return DeptorAccountCache(DBCommon.AccountTypeEnum.ConfiscatedBuilding)
+        End Get
+    End Property
+
+    ''' <summary>A preconstructed parameter: the generator's own (PreparePreconstructedParameterEx), then one step.</summary>
+    Private Sub PreconstructedParameters(ByVal currenDocumentId As Guid, ByVal props As InternalDS.PropsDataTable, ByVal changedRow As ParamsDS.ParamsRow)
+        PreparePreconstructedParameterEx(currenDocumentId, props, changedRow)
+        RaiseStepEvent()
+    End Sub
+
+    ''' <summary>A parameter read from a table of the case (datasource.dataname), then one step.</summary>
+    Private Sub OtherParameters(ByVal currenDocumentId As Guid, ByVal props As InternalDS.PropsDataTable, ByVal changedRow As ParamsDS.ParamsRow)
+        PrepareTableParameter(currenDocumentId, props, changedRow)
+        RaiseStepEvent()
+    End Sub
 
     ''' <summary>The procedure row of the document; Nothing when the procedure is unknown.</summary>
     Public Function GetFirstManagerProcedureRow() As ManagerProcedureDS.ManagerProcedureRow
