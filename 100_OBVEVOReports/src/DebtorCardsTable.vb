@@ -28,11 +28,11 @@ Public Class DebtorCardsTable
 
         Dim cells As New List(Of CS.ReportLib.CellRow)
 
-        cells.Add(New CS.ReportLib.CellRow("№ п/п", _textFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, _arrayOfColumnWidth(0), CellRowMergeType.No))
-        cells.Add(New CS.ReportLib.CellRow("Наименование кредитной организации", _textFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, _arrayOfColumnWidth(1), CellRowMergeType.No))
-        cells.Add(New CS.ReportLib.CellRow("Вид карты", _textFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, _arrayOfColumnWidth(2), CellRowMergeType.No))
-        cells.Add(New CS.ReportLib.CellRow("Номер карты", _textFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, _arrayOfColumnWidth(3), CellRowMergeType.No))
-        cells.Add(New CS.ReportLib.CellRow("Срок действия карты", _textFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, _arrayOfColumnWidth(4), CellRowMergeType.No))
+        cells.Add(New CS.ReportLib.CellRow("№ п/п", _textFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, _arrayOfColumnWidth(0), CellRowMergeType.None))
+        cells.Add(New CS.ReportLib.CellRow("Наименование кредитной организации", _textFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, _arrayOfColumnWidth(1), CellRowMergeType.None))
+        cells.Add(New CS.ReportLib.CellRow("Вид карты", _textFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, _arrayOfColumnWidth(2), CellRowMergeType.None))
+        cells.Add(New CS.ReportLib.CellRow("Номер карты", _textFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, _arrayOfColumnWidth(3), CellRowMergeType.None))
+        cells.Add(New CS.ReportLib.CellRow("Срок действия карты", _textFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, _arrayOfColumnWidth(4), CellRowMergeType.None))
 
         _dt.Rows.Add(cells)
 
@@ -52,22 +52,22 @@ Public Class DebtorCardsTable
         ' The dash row appears only when the debtor has no cards at all. If every card is virtual,
         ' the table has just the header.
         If debtorBankCardDS.DebtorBankCard.Count = 0 Then
-            cells = New List(Of CS.ReportLib.CellRow) From {New CS.ReportLib.CellRow("-", _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(0), CellRowMergeType.No), _
-                                   New CS.ReportLib.CellRow("-", _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(1), CellRowMergeType.No), _
-                                   New CS.ReportLib.CellRow("-", _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(2), CellRowMergeType.No), _
-                                   New CS.ReportLib.CellRow("-", _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(3), CellRowMergeType.No), _
-                                   New CS.ReportLib.CellRow("-", _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(4), CellRowMergeType.No)}
+            cells = New List(Of CS.ReportLib.CellRow) From {New CS.ReportLib.CellRow("-", _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(0), CellRowMergeType.None), _
+                                   New CS.ReportLib.CellRow("-", _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(1), CellRowMergeType.None), _
+                                   New CS.ReportLib.CellRow("-", _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(2), CellRowMergeType.None), _
+                                   New CS.ReportLib.CellRow("-", _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(3), CellRowMergeType.None), _
+                                   New CS.ReportLib.CellRow("-", _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(4), CellRowMergeType.None)}
             _dt.Rows.Add(cells)
         Else
             For Each cardRow As Data.DebtorBankCardDS.DebtorBankCardRow In debtorBankCardDS.DebtorBankCard
                 ' Virtual cards are skipped without using up a number, so the printed numbering
                 ' stays consecutive.
                 If Not cardRow.is_virtual Then
-                    cells = New List(Of CS.ReportLib.CellRow) From {New CS.ReportLib.CellRow(_numberRow.ToString, _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(0), CellRowMergeType.No), _
-                                           New CS.ReportLib.CellRow(cardRow.bank_name, _textFont, 0, 0, ContentAlignment.TopLeft, True, False, 0, _arrayOfColumnWidth(1), CellRowMergeType.No), _
-                                           New CS.ReportLib.CellRow(String.Empty, _textFont, 0, 0, ContentAlignment.TopRight, True, False, 0, _arrayOfColumnWidth(2), CellRowMergeType.No), _
-                                           New CS.ReportLib.CellRow(cardRow.card_num, _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(3), CellRowMergeType.No), _
-                                           New CS.ReportLib.CellRow(cardRow.card_exp_date, _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(4), CellRowMergeType.No)}
+                    cells = New List(Of CS.ReportLib.CellRow) From {New CS.ReportLib.CellRow(_numberRow.ToString, _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(0), CellRowMergeType.None), _
+                                           New CS.ReportLib.CellRow(cardRow.bank_name, _textFont, 0, 0, ContentAlignment.TopLeft, True, False, 0, _arrayOfColumnWidth(1), CellRowMergeType.None), _
+                                           New CS.ReportLib.CellRow(String.Empty, _textFont, 0, 0, ContentAlignment.TopRight, True, False, 0, _arrayOfColumnWidth(2), CellRowMergeType.None), _
+                                           New CS.ReportLib.CellRow(cardRow.card_num, _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(3), CellRowMergeType.None), _
+                                           New CS.ReportLib.CellRow(cardRow.card_exp_date, _textFont, 0, 0, ContentAlignment.TopCenter, True, False, 0, _arrayOfColumnWidth(4), CellRowMergeType.None)}
                     _dt.Rows.Add(cells)
                     _numberRow = _numberRow + 1
                 End If

@@ -37,20 +37,20 @@ Partial Public Class InventoryTable
             For i As Integer = 0 To 13
                 cells.Add(New CS.ReportLib.CellRow(String.Empty, _
                               innerFont, 0, 0, ContentAlignment.MiddleCenter, _
-                              True, False, 0, 12.3, CellRowMergeType.No))
+                              True, False, 0, 12.3, CellRowMergeType.None))
             Next
         Else
             For i As Integer = 0 To len - 1
                 cells.Add(New CS.ReportLib.CellRow(numberString(i), _
                               innerFont, 0, 0, ContentAlignment.MiddleCenter, _
-                              True, False, 0, 12.3, CellRowMergeType.No))
+                              True, False, 0, 12.3, CellRowMergeType.None))
             Next
             ' For a length of 14 or more, this adds nothing.
             If len < 14 Then
                 For i As Integer = len To 13
                     cells.Add(New CS.ReportLib.CellRow(String.Empty, _
                                             innerFont, 0, 0, ContentAlignment.MiddleCenter, _
-                                            True, False, 0, 12.3, CellRowMergeType.No))
+                                            True, False, 0, 12.3, CellRowMergeType.None))
                 Next
             End If
 
@@ -70,10 +70,10 @@ Partial Public Class InventoryTable
         Dim cells As New List(Of CS.ReportLib.CellRow)
 
         '№№ п/п	Наименование предметов	Количество предметов	Объявленная ценность, руб.
-        cells.Add(New CS.ReportLib.CellRow("№№ п/п", innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 37.2, CellRowMergeType.No))
-        cells.Add(New CS.ReportLib.CellRow("Наименование предметов", innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 121.1, CellRowMergeType.No))
-        cells.Add(New CS.ReportLib.CellRow("Количество предметов", innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 55.9, CellRowMergeType.No))
-        cells.Add(New CS.ReportLib.CellRow("Объявленная ценность, руб.", innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 61.0, CellRowMergeType.No))
+        cells.Add(New CS.ReportLib.CellRow("№№ п/п", innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 37.2, CellRowMergeType.None))
+        cells.Add(New CS.ReportLib.CellRow("Наименование предметов", innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 121.1, CellRowMergeType.None))
+        cells.Add(New CS.ReportLib.CellRow("Количество предметов", innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 55.9, CellRowMergeType.None))
+        cells.Add(New CS.ReportLib.CellRow("Объявленная ценность, руб.", innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 61.0, CellRowMergeType.None))
         dt.Rows.Add(cells)
 
         ' Creates the mail's outgoing folder if it is missing, then loads the shared documents
@@ -82,11 +82,11 @@ Partial Public Class InventoryTable
 
         Dim rowNumber As Integer = 1
         cells = New List(Of CS.ReportLib.CellRow)
-        cells.Add(New CS.ReportLib.CellRow(rowNumber, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 37.2, CellRowMergeType.No))
-        cells.Add(New CS.ReportLib.CellRow(outLetter.document_name, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 121.1, CellRowMergeType.No))
-        cells.Add(New CS.ReportLib.CellRow(1, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 55.9, CellRowMergeType.No))
+        cells.Add(New CS.ReportLib.CellRow(rowNumber, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 37.2, CellRowMergeType.None))
+        cells.Add(New CS.ReportLib.CellRow(outLetter.document_name, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 121.1, CellRowMergeType.None))
+        cells.Add(New CS.ReportLib.CellRow(1, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 55.9, CellRowMergeType.None))
 
-        cells.Add(New CS.ReportLib.CellRow(outLetter.declared_amount.ToString(), innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 61.0, CellRowMergeType.No))
+        cells.Add(New CS.ReportLib.CellRow(outLetter.declared_amount.ToString(), innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 61.0, CellRowMergeType.None))
 
         ' Row 1 is always the letter itself and is the only row that carries a declared value.
         ' File rows leave that cell blank.
@@ -95,10 +95,10 @@ Partial Public Class InventoryTable
         For Each doc As String In documents
             rowNumber += 1
             cells = New List(Of CS.ReportLib.CellRow)
-            cells.Add(New CS.ReportLib.CellRow(rowNumber, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 37.2, CellRowMergeType.No))
-            cells.Add(New CS.ReportLib.CellRow(doc, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 121.1, CellRowMergeType.No))
-            cells.Add(New CS.ReportLib.CellRow(1, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 55.9, CellRowMergeType.No))
-            cells.Add(New CS.ReportLib.CellRow(String.Empty, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 61.0, CellRowMergeType.No))
+            cells.Add(New CS.ReportLib.CellRow(rowNumber, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 37.2, CellRowMergeType.None))
+            cells.Add(New CS.ReportLib.CellRow(doc, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 121.1, CellRowMergeType.None))
+            cells.Add(New CS.ReportLib.CellRow(1, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 55.9, CellRowMergeType.None))
+            cells.Add(New CS.ReportLib.CellRow(String.Empty, innerFont, 0, 0, ContentAlignment.MiddleCenter, True, False, 0, 61.0, CellRowMergeType.None))
             dt.Rows.Add(cells)
         Next
         ' The count is the file rows plus the letter row. It holds a value only after this method

@@ -39,16 +39,16 @@ Public Class SubsidiaryReportTable
         Dim firstCellRowList As New List(Of CellRow)
         ' With StartMerge here and MiddleMerge in the second header row, the first three
         ' columns span both header rows.
-        firstCellRowList.Add(New CellRow("№ п/п", _textFont, , , ContentAlignment.MiddleCenter, True, , , _arrayOfColumnWidth(0), CellRowMergeType.StartMerge))
-        firstCellRowList.Add(New CellRow("Кредитор", _textFont, , , ContentAlignment.MiddleCenter, True, , , _arrayOfColumnWidth(1), CellRowMergeType.StartMerge))
-        firstCellRowList.Add(New CellRow("Размер требования кредитора (руб.)", _textFont, , , ContentAlignment.MiddleCenter, True, , , _arrayOfColumnWidth(2), CellRowMergeType.StartMerge))
+        firstCellRowList.Add(New CellRow("№ п/п", _textFont, , , ContentAlignment.MiddleCenter, True, , , _arrayOfColumnWidth(0), CellRowMergeType.Start))
+        firstCellRowList.Add(New CellRow("Кредитор", _textFont, , , ContentAlignment.MiddleCenter, True, , , _arrayOfColumnWidth(1), CellRowMergeType.Start))
+        firstCellRowList.Add(New CellRow("Размер требования кредитора (руб.)", _textFont, , , ContentAlignment.MiddleCenter, True, , , _arrayOfColumnWidth(2), CellRowMergeType.Start))
         firstCellRowList.Add(New CellRow("Выбор способа распоряжения правом требования о привлечении к субсидиарной ответственности, сделанный кредитором", _textFont, , , ContentAlignment.MiddleCenter, True, True, , 89.8))
         _dt.Rows.Add(firstCellRowList)
 
         Dim secondCellRowList As New List(Of CellRow)
-        secondCellRowList.Add(New CellRow("", _textFont, , , ContentAlignment.MiddleCenter, True, , 2, _arrayOfColumnWidth(0), CellRowMergeType.MiddleMerge))
-        secondCellRowList.Add(New CellRow("", _textFont, , , ContentAlignment.MiddleCenter, True, , 2, _arrayOfColumnWidth(1), CellRowMergeType.MiddleMerge))
-        secondCellRowList.Add(New CellRow("", _textFont, , , ContentAlignment.MiddleCenter, True, , 2, _arrayOfColumnWidth(2), CellRowMergeType.MiddleMerge))
+        secondCellRowList.Add(New CellRow("", _textFont, , , ContentAlignment.MiddleCenter, True, , 2, _arrayOfColumnWidth(0), CellRowMergeType.Continue))
+        secondCellRowList.Add(New CellRow("", _textFont, , , ContentAlignment.MiddleCenter, True, , 2, _arrayOfColumnWidth(1), CellRowMergeType.Continue))
+        secondCellRowList.Add(New CellRow("", _textFont, , , ContentAlignment.MiddleCenter, True, , 2, _arrayOfColumnWidth(2), CellRowMergeType.Continue))
         secondCellRowList.Add(New CellRow("Взыскание задолженности по требованию в рамках процедуры, применяемой в деле о банкротстве", _textFont, , , ContentAlignment.MiddleCenter, True, , , _arrayOfColumnWidth(3)))
         secondCellRowList.Add(New CellRow("Продажа требования по правилам п.2 ст.140 Федерального закона от 26.10.2002 N 127-ФЗ«О несостоятельности (банкротстве)»", _textFont, , , ContentAlignment.MiddleCenter, True, , , _arrayOfColumnWidth(4)))
         secondCellRowList.Add(New CellRow("Уступка кредитору части требования в размере требования кредитора", _textFont, , , ContentAlignment.MiddleCenter, True, , , _arrayOfColumnWidth(5)))

@@ -358,6 +358,7 @@ namespace Microsoft.Office.Interop.Word
         public object Delete([Optional] ref object Unit, [Optional] ref object Count)
         {
             int length = End - Start;
+            if (Cell == null && length > 0) Document.TableList.RemoveAll(t => t.Anchor >= Start && t.Anchor < End);
             Text = "";
             return length;
         }
@@ -385,6 +386,34 @@ namespace Microsoft.Office.Interop.Word
             Text = "\f";
         }
 
+        public Characters Characters => new CharactersImpl(End - Start);
+
+        /// <summary>A collapsed range at the last table, or at the start of the last line (Which is wdGoToLast).</summary>
+        public Range GoTo([Optional] ref object What, [Optional] ref object Which, [Optional] ref object Count, [Optional] ref object Name)
+        {
+            int at;
+            if (What is WdGoToItem item && item == WdGoToItem.wdGoToTable)
+            {
+                at = Document.TableList.Count > 0 ? Document.TableList.Last().Anchor : Document.Text.Length;
+            }
+            else
+            {
+                string text = Document.Text.ToString().TrimEnd('\r');
+                at = text.LastIndexOf('\r') + 1;
+            }
+            return Document.NewRange(at, at);
+        }
+
+        /// <summary>Moves the end (wdExtend) or the whole range (wdMove) to the end of the story.</summary>
+        public object EndOf([Optional] ref object Unit, [Optional] ref object Extend)
+        {
+            int length = Document.Text.Length;
+            int moved = length - End;
+            End = length;
+            if (!(Extend is WdMovementType type && type == WdMovementType.wdExtend)) Start = length;
+            return moved;
+        }
+
         /// <summary>Moves this range after the text between start and end became delta longer.</summary>
         internal void Shift(int start, int end, int delta)
         {
@@ -405,6 +434,16 @@ namespace Microsoft.Office.Interop.Word
                 End = Math.Min(End, start + Math.Max(0, end - start + delta));
             }
         }
+    }
+
+    public class CharactersImpl : Characters
+    {
+        internal CharactersImpl(int count)
+        {
+            Count = count;
+        }
+
+        public int Count { get; }
     }
 
     public class WordsImpl : Words

@@ -89,6 +89,14 @@ namespace Microsoft.Office.Interop.Word
         object Delete([Optional] ref object Unit, [Optional] ref object Count);
         void InsertFile(string FileName, [Optional] ref object Range, [Optional] ref object ConfirmConversions, [Optional] ref object Link, [Optional] ref object Attachment);
         void InsertBreak([Optional] ref object Type);
+        Characters Characters { get; }
+        Range GoTo([Optional] ref object What, [Optional] ref object Which, [Optional] ref object Count, [Optional] ref object Name);
+        object EndOf([Optional] ref object Unit, [Optional] ref object Extend);
+    }
+    [ComImport, Guid("0a4b4a5c-5d3e-4f35-9c1e-1f6d6c2b7a10")]
+    public interface Characters
+    {
+        int Count { get; }
     }
     [ComImport, Guid("eb2f4b6b-f2c4-bb5c-f407-0e546c6ccd3e")]
     public interface Words : System.Collections.IEnumerable

@@ -1,6 +1,6 @@
 Imports System.Diagnostics
 Imports System.Web.Script.Serialization
-Imports Word
+Imports Microsoft.Office.Interop.Word
 Imports log4net
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
