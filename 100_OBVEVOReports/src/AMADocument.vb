@@ -92,7 +92,7 @@ Public Class AMADocument
         Dim defaultTemplateDir As String = CS.ReportLib.Config.TheInstance.TplCustomDir
         ' Custom documents come from TplCustomDir, all others from the user template example
         ' folder.
-        If Not doc.custom Then defaultTemplateDir = GARTARO.Common.Settings.Instance.UserTemplateExampleFolder
+        If Not doc.custom Then defaultTemplateDir = Global.OBVEVO.Common.Settings.Instance.UserTemplateExampleFolder
         Return defaultTemplateDir
     End Function
 
@@ -125,7 +125,7 @@ Public Class AMADocument
                 lowerIdentities.Add(l.ToLower)
             Next
             For Each elem As AMAElement In MyBase.GetElements
-                elem.DocumentFields = Me._fields
+                elem.TagList = Me._fields
                 Dim Attributes As Hashtable = Me.GetAttributes(elem, True)
                 Dim key As CS.ReportLib.Attribute
                 For Each key In Attributes.Keys
@@ -228,7 +228,7 @@ Public Class AMADocument
         AddMarkerToNameToParams(rdsParams, ECourt._ParamIdentities, 3)
         AddMarkerToNameToParams(rdsParams, EBank._ParamIdentities, 4)
         AddMarkerToNameToParams(rdsParams, ENewsPaper._ParamIdentities, 5)
-        AddMarkerToNameToParams(rdsParams, EPublication.ParamIdentities, 5)
+        AddMarkerToNameToParams(rdsParams, EPublication.NewspaperParamIdentities, 5)
         AddMarkerToNameToParams(rdsParams, EOrganization._ParamIdentities, 6)
         AddMarkerToNameToParams(rdsParams, EOther._ParamIdentities, 7)
         AddMarkerToNameToParams(rdsParams, ESelfControl._ParamIdentities, 9)

@@ -393,7 +393,7 @@ Partial Public MustInherit Class BaseGenerator
                 End If
 
                 s.Append("<td  align=""left"">")
-                s.Append(XmlUtils.Escape(cntStr))
+                s.Append(XmlUtils.EscapeTags(cntStr))
                 s.Append("</td>")
 
                 tSumm = dr.Summ / ThousandDivider

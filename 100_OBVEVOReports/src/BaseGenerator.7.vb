@@ -90,7 +90,7 @@ Partial Public MustInherit Class BaseGenerator
             If paramQuery <> String.Empty Then
 
                 ReportParams = ParamBO.GetBySetQuery(DocumentID, paramQuery)
-                AMADocument.FillDependentParamRows(ReportParams)
+                AMADocument.UpdateOwnerNamesForParams(ReportParams)
             End If
         End If
 

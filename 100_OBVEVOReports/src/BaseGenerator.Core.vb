@@ -144,6 +144,71 @@ Partial Public MustInherit Class BaseGenerator
         Return ManagerProcedureCache.ManagerProcedure(0)
     End Function
 
+    ''' <summary>The title of the manager in the procedure type (ProcedureList.managertitle).</summary>
+    Protected ReadOnly Property ProcedureManagerTitle As String
+        Get
+            Dim row As ProcedureDS.ProcedureRow = Data.BO.ProcedureBO.GetById(ProcedureID).Procedure.FirstOrDefault()
+            If row Is Nothing OrElse row.IsmanagertitleNull Then Return String.Empty
+            Return row.managertitle
+        End Get
+    End Property
+
+    ''' <summary>The judge of the procedure; empty when none is entered.</summary>
+    Public Function GetJudgeName() As String
+        Dim row As ManagerProcedureDS.ManagerProcedureRow = GetFirstManagerProcedureRow()
+        If row Is Nothing OrElse row.Isjudge_nameNull Then Return String.Empty
+        Return row.judge_name
+    End Function
+
+    ''' <summary>The full name of the document's debtor, a citizen, in the genitive.</summary>
+    Public Function GetPhysicalDebtorFioRod() As String
+        If DeptorCache.Deptor.Count = 0 Then Return String.Empty
+        Return GetPhysicalDebtorFioRod(DeptorCache.Deptor(0))
+    End Function
+
+    ''' <summary>The full name of a debtor who is a citizen, in the genitive (sex True is a man).</summary>
+    Public Shared Function GetPhysicalDebtorFioRod(ByVal debtor As DeptorDS.DeptorRow) As String
+        Dim fio As String = Common.StringUtils.FullName(If(debtor.Isfirst_nameNull, "", debtor.first_name),
+                                                        If(debtor.Ismiddle_nameNull, "", debtor.middle_name),
+                                                        If(debtor.Islast_nameNull, "", debtor.last_name))
+        Dim isFemale As Boolean = Not debtor.IssexNull AndAlso Not debtor.sex
+        Return Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(fio, Domain.Declension.Padezh.Genitive, isFemale)
+    End Function
+
+    ''' <summary>
+    ''' The manager's and the debtor's details for a document's header, as the programs build them
+    ''' for their own headers: a citizen debtor's name in the genitive, the manager's address from
+    ''' its parts when the combined one is empty, "-" for a missing phone.
+    ''' </summary>
+    Public Function GetDataManager(ByVal documentId As Guid) As Data.BO.HeaderBO.GetManagerData
+        Dim managerProcedure As ManagerProcedureDS.ManagerProcedureRow = GetFirstManagerProcedureRow()
+        Dim manager As ManagerDS.ManagerRow = Data.BO.ManagerBO.GetById(ManagerID).Manager.FirstOrDefault()
+        If managerProcedure Is Nothing OrElse manager Is Nothing OrElse DeptorCache.Deptor.Count = 0 Then Return Nothing
+        Dim debtor As DeptorDS.DeptorRow = DeptorCache.Deptor(0)
+        Dim title As String = ProcedureManagerTitle
+
+        Dim header As New Data.BO.HeaderBO.GetManagerData()
+        header.DeptorName = If(DBCommon.ProcedureForPhysical(managerProcedure.procedure_id), GetPhysicalDebtorFioRod(debtor), debtor.name)
+        header.DefaultPostAddress = manager.default_post_address
+        header.ManagerName = Common.StringUtils.FullName(manager.firstname, manager.middlename, manager.lastname)
+        header.ManagerAdress = If(manager.Isc_addressNull(), String.Empty, manager.c_address)
+        If String.IsNullOrEmpty(header.ManagerAdress) Then
+            header.ManagerAdress = Common.StringUtils.Address(manager.a_index, manager.a_region, manager.a_city, manager.a_address, Common.StringUtils.AddressForm.Full)
+        End If
+        header.ManagerPhone = If(manager.IsphoneNull(), "-", manager.phone)
+        header.ManagerEmail = If(manager.IsemailNull(), String.Empty, manager.email)
+        header.ManagerMemberOf = manager.memberof
+        header.DeptorFax = manager.fax
+        header.DeptorFullName = debtor.fullname
+        header.DeptorINN = debtor.inn
+        header.DeptorKPP = debtor.kpp
+        header.DeptorAdress = Common.StringUtils.Address(debtor.post_index, debtor.region1, debtor.city, debtor.a_address, Common.StringUtils.AddressForm.Full)
+        header.ProcedureTitle = title.ToUpper()
+        header.ProcedureManagerTitle = If(title.Length = 0, title, title.Substring(0, 1).ToUpper() & title.Substring(1))
+        header.ManagerProcedure = managerProcedure
+        Return header
+    End Function
+
     Protected Sub RaiseInitEvent(ByVal count As Integer)
         RaiseEvent DocumentGeneratorInit(Me, New DocumentGeneratorInitEventArgs(count))
     End Sub

@@ -32,7 +32,7 @@ Public Class EPhysical
         Dim gen As DocumentGenerator = DirectCast(context, DocumentGenerator)
         Dim JudgeName As String = gen.GetJudgeName
         Dim debtorFioRod As String = gen.GetPhysicalDebtorFioRod
-        Dim FictitiousBankruptcyEvidence As New FictitiousBankruptcyEvidence(gen.GetManProcRow)
+        Dim FictitiousBankruptcyEvidence As New FictitiousBankruptcyEvidence(gen.GetFirstManagerProcedureRow)
         ' The fictitious-bankruptcy text is set before MyBase._Eval runs.
         fictitious_bankruptcy_evidence.Value = FictitiousBankruptcyEvidence.GetFictitiousBankruptcyEvidence(JudgeName, debtorFioRod)
         MyBase._Eval(context)

@@ -79,7 +79,7 @@ Public NotInheritable Class ImageUtils
 
         ' AAdvGraphicView is read from the shared settings on every call. The Xceed branch
         ' receives neither Title nor TitleFont, so its image carries no title.
-        If GARTARO.Common.Settings.Instance.AAdvGraphicView Then
+        If Global.OBVEVO.Common.Settings.Instance.AAdvGraphicView Then
             Return XceedGraph(ImageWidth, ImageHeight, Data, LabelFormatString)
         Else
             Return CommonGraph(ImageWidth, ImageHeight, Title, TitleFont, Data, LabelFormatString)
@@ -105,7 +105,7 @@ Public NotInheritable Class ImageUtils
 
         ' IsColor reaches only the Xceed branch. Both branches may return Nothing for empty
         ' input.
-        If GARTARO.Common.Settings.Instance.AAdvGraphicView Then
+        If Global.OBVEVO.Common.Settings.Instance.AAdvGraphicView Then
             Return XCeedPie(ImageWidth, ImageHeight, Data, IsColor)
         Else
             Return CommonPie(ImageWidth, ImageHeight, Title, TitleFont, Data, LabelFormatString)
@@ -130,7 +130,7 @@ Public NotInheritable Class ImageUtils
 
         ' Both branches check the same amounts and draw a message image rather than returning
         ' Nothing when the data cannot be plotted.
-        If GARTARO.Common.Settings.Instance.AAdvGraphicView Then
+        If Global.OBVEVO.Common.Settings.Instance.AAdvGraphicView Then
             Return XceedCrossGraph(ImageWidth, ImageHeight, Data)
         Else
             Return CommonCrossGraph(ImageWidth, ImageHeight, Title, TitleFont, Data)
@@ -985,7 +985,7 @@ Public NotInheritable Class ImageUtils
             ' With all values 0 the range would be empty, so the top is set to 1.
             If (MinYValue = 0) AndAlso (MaxYValue = 0) Then MaxYValue = 1
             ' The upper bound is 10% above MaxValue, rounded up: 1234 gives 1358.
-            Dim s As ScaleCalculator = New ScaleCalculator(BottomMargin + WorkAreaHeight, WorkAreaHeight, MinYValue, Math.Ceiling(MaxYValue * 1.1))
+            Dim s As AxisScale = New AxisScale(BottomMargin + WorkAreaHeight, WorkAreaHeight, MinYValue, Math.Ceiling(MaxYValue * 1.1))
 
             'Интервал между точками по оси X
             Dim StepX As Integer = CInt(Math.Ceiling(WorkAreaWidth / (Data.Count - 1)))
@@ -994,7 +994,7 @@ Public NotInheritable Class ImageUtils
             'Создаем коллекцию абсолютных координат точек
             Dim ptColl As New ArrayList
             For i As Integer = 0 To Data.Count - 1
-                ptColl.Add(New Point(RightMargin + i * StepX, s.GetScaledValue(Data.Item(i).Value)))
+                ptColl.Add(New Point(RightMargin + i * StepX, s.Translate(Data.Item(i).Value)))
             Next i
 
             'Заполняем фон графика основным цветом и областью минимального значения
@@ -1049,7 +1049,7 @@ Public NotInheritable Class ImageUtils
             ' Y labels go upward from the baseline in value steps until they leave the plot.
             ' When StepY is not positive, only one label at the minimum is drawn before y is
             ' forced past the top.
-            Dim StepY As Double = s.GetUpperValue(CInt(Math.Ceiling(item_xCoordSize.Height * 2)))
+            Dim StepY As Double = s.GetGridStep(CInt(Math.Ceiling(item_xCoordSize.Height * 2)))
             Dim YAxisValue As Double = MinYValue
             Dim UpperY As Integer = 2000
             Dim y As Integer = BottomMargin + WorkAreaHeight
@@ -1059,7 +1059,7 @@ Public NotInheritable Class ImageUtils
                 If StepY > 0 Then
                     YAxisValue += StepY
                     UpperY = y
-                    y = s.GetScaledValue(YAxisValue)
+                    y = s.Translate(YAxisValue)
                 Else
                     UpperY = y
                     y = BottomMargin - 1

@@ -243,7 +243,7 @@ Public Class MeasureTable
 	Private Function AppendSingleMeasureToTable(measure As MeasureTableItem, num As Integer) As String
 		Dim builder As New StringBuilder
 		builder.Append("<tr><td valign=""top"">")
-		Dim msg As String = XmlUtils.Encode(measure.measureMessage)
+		Dim msg As String = XmlUtils.EscapeTags(measure.measureMessage)
 		' Encoding runs before CRLF pairs become <br/>, so the tags are not escaped. A lone LF
 		' is left unchanged.
 		msg = msg.Replace(vbCrLf, "<br/>")
@@ -264,7 +264,7 @@ Public Class MeasureTable
 		Else
 			' CRLFs in the result, including those GetResult appends after generic reply
 			' lines, become line breaks.
-			Dim resultStr As String = $"</td><td valign=""top"">{XmlUtils.Encode(measure.measureResult)}</td></tr>"
+			Dim resultStr As String = $"</td><td valign=""top"">{XmlUtils.EscapeTags(measure.measureResult)}</td></tr>"
 			resultStr = resultStr.Replace(vbCrLf, "<br/>")
 			builder.Append(resultStr)
 		End If
@@ -318,7 +318,7 @@ Public Class MeasureTable
 					' debtor's short name plus the director's name when one is set. No type,
 					' or any other type, declines the sender into the nominative.
 					If outRow.Istype_requestNull Then
-						senderString = StringUtils.GetTextToPadezh(mailIn.sender, OBVEVO.Domain.Declension.Padezh.Nominative)
+						senderString = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(mailIn.sender, OBVEVO.Domain.Declension.Padezh.Nominative)
 					ElseIf outRow.type_request = OBVEVO.Data.DBCommon.DebtorNameRequestType.Bailiffs Then
 						senderString = debtorInfo.FullNameGenetive
 					ElseIf outRow.type_request = OBVEVO.Data.DBCommon.DebtorNameRequestType.Courts Then
@@ -329,7 +329,7 @@ Public Class MeasureTable
 							senderString = senderString & ", " & MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(debtorInfo.DirectorFullName, OBVEVO.Domain.Declension.Padezh.Nominative, New Склонятель().Проанализировать(debtorInfo.DirectorFullName).РодЧисло <> 0)
 						End If
 					Else
-						senderString = StringUtils.GetTextToPadezh(mailIn.sender, OBVEVO.Domain.Declension.Padezh.Nominative)
+						senderString = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(mailIn.sender, OBVEVO.Domain.Declension.Padezh.Nominative)
 					End If
 					If mailIn.Isreceipt_dateNull Then
 						' Without a receipt date, a non-empty report string is used as is,
@@ -338,7 +338,7 @@ Public Class MeasureTable
 						If mailIn.Isreport_stringNull OrElse String.IsNullOrEmpty(mailIn.report_string) Then
 							resultStr.AppendFormat("Получен ответ от {0}" & vbCrLf, senderString)
 						Else
-							resultStr.Append(XmlUtils.Encode(mailIn.report_string).Trim())
+							resultStr.Append(XmlUtils.EscapeTags(mailIn.report_string).Trim())
 						End If
 					Else
 						' Only null is checked here, so an empty report string with a receipt
@@ -354,7 +354,7 @@ Public Class MeasureTable
 								' The pattern checks only digits and dots, so "99.99.9999" is
 								' stripped too.
 								Dim datePrefixRegex As Regex = New Regex("^\d\d\.\d\d\.\d\d\d\d")
-								Dim report_string As String = XmlUtils.Encode(mailIn.report_string)
+								Dim report_string As String = XmlUtils.EscapeTags(mailIn.report_string)
 								' The match is tested on the raw text, but the replacement
 								' runs on the encoded text.
 								If datePrefixRegex.Match(mailIn.report_string).Success Then
@@ -362,7 +362,7 @@ Public Class MeasureTable
 								End If
 								itemString = report_string
 							Else
-								itemString = XmlUtils.Encode(mailIn.report_string)
+								itemString = XmlUtils.EscapeTags(mailIn.report_string)
 							End If
 							resultStr.AppendFormat("{0} {1}", mailIn.receipt_date.ToShortDateString, itemString.Trim())
 						End If

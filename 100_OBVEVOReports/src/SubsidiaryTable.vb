@@ -126,7 +126,7 @@ FIN:
 
         Dim persons As String = String.Join(", ", prosecution.GetControlPersonNames)
 
-        sb.AppendFormat("<td>{0}</td>", XmlUtils.PrepareAttribute(persons))
+        sb.AppendFormat("<td>{0}</td>", XmlUtils.EscapeTags(persons))
 
         If prosecution.SendDate.HasValue Then
             sb.AppendFormat("<td align='center'>{0}</td>", prosecution.SendDate.Value.ToShortDateString)
@@ -145,7 +145,7 @@ FIN:
         End If
 
         If Not String.IsNullOrEmpty(prosecution.ProsecutionResult) Then
-            sb.AppendFormat("<td>{0}</td>", XmlUtils.PrepareAttribute(prosecution.ProsecutionResult))
+            sb.AppendFormat("<td>{0}</td>", XmlUtils.EscapeTags(prosecution.ProsecutionResult))
         Else
             sb.Append("<td>&#xA0;</td>")
         End If
@@ -156,7 +156,7 @@ FIN:
 
         sb.Append("<tr>")
         sb.AppendFormat("<td align='center'>{0}</td>", num)
-        sb.AppendFormat("<td>{0}</td>", XmlUtils.PrepareAttribute(subsidiary.ПривлечённыеЛица))
+        sb.AppendFormat("<td>{0}</td>", XmlUtils.EscapeTags(subsidiary.ПривлечённыеЛица))
 
         If subsidiary.ДатаТребований.HasValue Then
             sb.AppendFormat("<td align='center'>{0}</td>", subsidiary.ДатаТребований.Value.ToShortDateString)
@@ -172,7 +172,7 @@ FIN:
             sb.Append("<td align='right'>&#xA0;</td>")
         End If
 
-        sb.AppendFormat("<td>{0}</td>", XmlUtils.PrepareAttribute(subsidiary.Результат))
+        sb.AppendFormat("<td>{0}</td>", XmlUtils.EscapeTags(subsidiary.Результат))
 
         sb.Append("</tr>")
     End Sub
