@@ -44,7 +44,7 @@ Partial Public MustInherit Class BaseGenerator
         Dim realEstateGroup = Util.ConvertLongToGuid(16)
         Dim SubGroupID = ItemGroupBO.GetSubGroup(ManProcID, realEstateGroup).ItemGroup.Select(Function(it) it.g_id).ToList
         SubGroupID.Add(realEstateGroup)
-        For Each row In ItemListCache.ItemList.Where(Function(it) Not SubGroupID.Contains(it.g_id))
+        For Each row In ItemListCache.ItemList.Where(Function(it) Not SubGroupID.Contains(it.group_id))
             ' Only items explicitly flagged as available are listed; a null flag counts as not
             ' available.
             If Not row.Isis_availableNull AndAlso row.is_available Then
@@ -417,7 +417,7 @@ Partial Public MustInherit Class BaseGenerator
                 If Not dr.Issum_repaid_debtorNull Then sum_repaid_debtor = dr.sum_repaid_debtor
                 If Not dr.IsExactSummNull Then ExactSumm = dr.ExactSumm
                 If Not dr.Isdebt_saleNull Then
-                    debtInfo = (New Web.Script.Serialization.JavaScriptSerializer).Deserialize(Of Global.GARTARO.Domain.DebtorDebt.DebtSaleData)(dr.debt_sale)
+                    debtInfo = (New System.Web.Script.Serialization.JavaScriptSerializer).Deserialize(Of Global.GARTARO.Domain.DebtorDebt.DebtSaleData)(dr.debt_sale)
                     If debtInfo.IsSold Then
                         If Not String.IsNullOrEmpty(debtInfo.SoldSum) Then
                             SoldSumm += Convert.ToDouble(debtInfo.SoldSum)
@@ -441,11 +441,11 @@ Partial Public MustInherit Class BaseGenerator
             gg.ErrorFormat("Ошибка при обработке данных о дебиторской задолженности: {0}", ex)
         End Try
 
-        Dim jss As New Web.Script.Serialization.JavaScriptSerializer()
+        Dim jss As New System.Web.Script.Serialization.JavaScriptSerializer()
 
         If personalProperty.Count > 0 Then
             ' Only personal-property items in the debt group take part.
-            PersonalPropertyInfoList = personalProperty.Where(Function(r) r.GroupId = DebtGroup.Id).ToList()
+            PersonalPropertyInfoList = personalProperty.Where(Function(r) r.GroupId = DebtGroup.GroupId).ToList()
             For Each item As PersonalPropertyItem In PersonalPropertyInfoList
                 ' This first pass must run before the row loop below, so that the shares of
                 ' these rows are taken against a total that already includes their cost. Only
@@ -583,7 +583,7 @@ Partial Public MustInherit Class BaseGenerator
                         Dim str As String = "№ " & HttpUtility.HtmlEncode(info.NumberContract)
                         str = str & " от "
                         str = str & info.DateContract
-                        str = str & GetAmendmentToContract(info, row)
+                        str = str & GetAdditionalContractInfoRemuneration(info, row)
                         s.Append(str)
                         s.Append("</td>")
                         s.Append("<td align=""center"">").Append(ManagerProcedureTeamBO.SafeGetAdditionalContractAmount(info.Amount, info.PaymentType, info.Regularity)).Append("</td>")

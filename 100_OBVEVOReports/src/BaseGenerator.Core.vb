@@ -209,6 +209,13 @@ Partial Public MustInherit Class BaseGenerator
         Return header
     End Function
 
+    ''' <summary>The number of digits after the decimal point that the value needs (1.250 gives 2).</summary>
+    Protected Shared Function GetDigitCount(ByVal value As Decimal) As Integer
+        Dim text As String = (value / 1.0000000000000000000000000000D).ToString(Globalization.CultureInfo.InvariantCulture)
+        Dim point As Integer = text.IndexOf("."c)
+        Return If(point < 0, 0, text.Length - point - 1)
+    End Function
+
     Protected Sub RaiseInitEvent(ByVal count As Integer)
         RaiseEvent DocumentGeneratorInit(Me, New DocumentGeneratorInitEventArgs(count))
     End Sub

@@ -263,7 +263,7 @@ Partial Public MustInherit Class BaseGenerator
         groupIds.Add(movingID)
         ' Where keeps the cache order, so the contiguous-group rule from the base list still
         ' applies to this filtered list.
-        Dim itemListSort As List(Of ItemListDS.ItemListRow) = ItemListCache.ItemList.Where(Function(x) groupIds.Contains(x.g_id)).ToList()
+        Dim itemListSort As List(Of ItemListDS.ItemListRow) = ItemListCache.ItemList.Where(Function(x) groupIds.Contains(x.group_id)).ToList()
 
         ' Объявляем десериализатор
         Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer

@@ -17,5 +17,9 @@ namespace OBVEVO.Domain.PersonalProperty
         public int ReportOrderBy { get; set; }
 
         public bool IsCustom { get; set; }
+
+        /// <summary>The group of the debts owed to the citizen (receivables, group 0x1C).</summary>
+        [JsonIgnore]
+        public bool IsDebt => GroupId == new Guid("0000001C-0000-0000-0000-000000000000");
     }
 }
