@@ -157,17 +157,17 @@ Partial Public MustInherit Class BaseGenerator
         End If
 
         sb.Append(firstQueueHeader)
-        AppendRowWithInterestRate(QueueRegistryCur.FirstQueue, sb, creditorClaims, mp)
+        AppendRowWithInterestRate(DBCommon.CreditorRegistryQueueType.EleventhQueue, sb, creditorClaims, mp)
         sb.Append(secondQueueHeader)
-        AppendRowWithInterestRate(QueueRegistryCur.SecondQueue, sb, creditorClaims, mp)
+        AppendRowWithInterestRate(DBCommon.CreditorRegistryQueueType.EleventhProlongQueue, sb, creditorClaims, mp)
         sb.Append(thirdQueueHeader)
-        AppendRowWithInterestRate(QueueRegistryCur.ThirdQueue, sb, creditorClaims, mp)
+        AppendRowWithInterestRate(DBCommon.CreditorRegistryQueueType.TwelfthQueue, sb, creditorClaims, mp)
         sb.Append(fourthQueueHeader)
-        AppendRowWithInterestRate(QueueRegistryCur.FourthQueue, sb, creditorClaims, mp)
+        AppendRowWithInterestRate(DBCommon.CreditorRegistryQueueType.ThirteenthQueue, sb, creditorClaims, mp)
         ' The fifth queue and its header are written only when a header is supplied.
         If Not String.IsNullOrEmpty(fifthQueueHeader) Then
             sb.Append(fifthQueueHeader)
-            AppendRowWithInterestRate(QueueRegistryCur.FifthQueue, sb, creditorClaims, mp)
+            AppendRowWithInterestRate(DBCommon.CreditorRegistryQueueType.ThirdQueueWithoutRights, sb, creditorClaims, mp)
         End If
 
         sb.Append("<tr>")

@@ -62,7 +62,7 @@ Public Class ERegistryCurrent
 		If TypeOf d Is BaseGenerator Then
 			Dim gn As BaseGenerator = CType(d, BaseGenerator)
 			For Each a As Attribute In c.GetAttributes()
-				AttributeCalculator.Calculate(a, gn)
+				a.XSetValueByParams(gn)
 			Next
 		End If
 	End Sub
@@ -74,11 +74,11 @@ Public Class ERegistryCurrent
 
 		' The five queue elements are appended before any claim row. SortRows later appends the
 		' rows in this same queue order.
-		AppendChild(New ERegistryCurrentQueue(QueueRegistryCur.RegiistryBankruptcy))
-		AppendChild(New ERegistryCurrentQueue(QueueRegistryCur.DropBankruptcy))
-		AppendChild(New ERegistryCurrentQueue(QueueRegistryCur.MoreCannotBePaid))
-		AppendChild(New ERegistryCurrentQueue(QueueRegistryCur.WithdrawnProcedure))
-		AppendChild(New ERegistryCurrentQueue(QueueRegistryCur.ExtractedClaimsOther))
+		AppendChild(New ERegistryCurrentQueue(DBCommon.CreditorRegistryQueueType.EleventhQueue))
+		AppendChild(New ERegistryCurrentQueue(DBCommon.CreditorRegistryQueueType.EleventhProlongQueue))
+		AppendChild(New ERegistryCurrentQueue(DBCommon.CreditorRegistryQueueType.TwelfthQueue))
+		AppendChild(New ERegistryCurrentQueue(DBCommon.CreditorRegistryQueueType.ThirteenthQueue))
+		AppendChild(New ERegistryCurrentQueue(DBCommon.CreditorRegistryQueueType.ThirdQueueWithoutRights))
 		Dim rowlist As New List(Of ERegistryCurrentRow)
 		Dim currdebtsum As Decimal = 0D
 		Dim paymentsum As Decimal = 0D
@@ -93,7 +93,7 @@ Public Class ERegistryCurrent
 		If registryCurrentContext.GroupAward Then
 			'Временные управляющие
 			Dim countgroups = 0
-			Dim tmp = From g In dt Where g.include AndAlso g._queue = QueueRegistryCur.RegiistryBankruptcy AndAlso
+			Dim tmp = From g In dt Where g.include AndAlso g._queue = DBCommon.CreditorRegistryQueueType.EleventhQueue AndAlso
 			          Regex.IsMatch(g.commitment, temporaryManRexExp, RegexOptions.IgnoreCase)
 			Dim resultGrouped As IList = tmp.GroupBy(Function(res) res._contact_id).ToList()
 			For Each group As IList(Of CreditorRegistryDS.CreditorClaimRow) In resultGrouped
@@ -107,7 +107,7 @@ Public Class ERegistryCurrent
 				countgroups = countgroups + 1
 			Next
 			'Конкурсные управляющие
-			tmp = From g In dt Where g.include AndAlso g._queue = QueueRegistryCur.RegiistryBankruptcy AndAlso
+			tmp = From g In dt Where g.include AndAlso g._queue = DBCommon.CreditorRegistryQueueType.EleventhQueue AndAlso
 			      Regex.IsMatch(g.commitment, competitionManRexExp, RegexOptions.IgnoreCase)
 			resultGrouped = tmp.GroupBy(Function(res) res._contact_id).ToList()
 			For Each group As IList(Of CreditorRegistryDS.CreditorClaimRow) In resultGrouped
@@ -121,7 +121,7 @@ Public Class ERegistryCurrent
 				countgroups = countgroups + 1
 			Next
 			'Финансовые управляющие
-			tmp = From g In dt Where g.include AndAlso g._queue = QueueRegistryCur.RegiistryBankruptcy AndAlso
+			tmp = From g In dt Where g.include AndAlso g._queue = DBCommon.CreditorRegistryQueueType.EleventhQueue AndAlso
 			      Regex.IsMatch(g.commitment, financialManRexExp, RegexOptions.IgnoreCase)
 			resultGrouped = tmp.GroupBy(Function(res) res._contact_id).ToList()
 			For Each group As IList(Of CreditorRegistryDS.CreditorClaimRow) In resultGrouped
@@ -135,7 +135,7 @@ Public Class ERegistryCurrent
 				countgroups = countgroups + 1
 			Next
 			'Внешние управляющие
-			tmp = From g In dt Where g.include AndAlso g._queue = QueueRegistryCur.RegiistryBankruptcy AndAlso
+			tmp = From g In dt Where g.include AndAlso g._queue = DBCommon.CreditorRegistryQueueType.EleventhQueue AndAlso
 			      Regex.IsMatch(g.commitment, externalManRexExp, RegexOptions.IgnoreCase)
 			resultGrouped = tmp.GroupBy(Function(res) res._contact_id).ToList()
 			For Each group As IList(Of CreditorRegistryDS.CreditorClaimRow) In resultGrouped
@@ -154,12 +154,12 @@ Public Class ERegistryCurrent
 			'Не попавшие в начисления
 			src =
 				(From g In registryCurrentContext.Data.CreditorClaim
-					Where (g._queue = QueueRegistryCur.RegiistryBankruptcy AndAlso
+					Where (g._queue = DBCommon.CreditorRegistryQueueType.EleventhQueue AndAlso
 					       Not Regex.IsMatch(g.commitment, temporaryManRexExp, RegexOptions.IgnoreCase) AndAlso
 					       Not Regex.IsMatch(g.commitment, competitionManRexExp, RegexOptions.IgnoreCase) AndAlso
 					       Not Regex.IsMatch(g.commitment, financialManRexExp, RegexOptions.IgnoreCase) AndAlso
 					       Not Regex.IsMatch(g.commitment, externalManRexExp, RegexOptions.IgnoreCase)) _
-						OrElse g._queue > QueueRegistryCur.RegiistryBankruptcy).ToList()
+						OrElse g._queue > DBCommon.CreditorRegistryQueueType.EleventhQueue).ToList()
 		Else
 			src = registryCurrentContext.Data.CreditorClaim.ToList()
 		End If
@@ -200,11 +200,11 @@ Public Class ERegistryCurrent
 			End If
 		Next
 		'Обороты группируются и выстраиваются
-		Me.SortRows(rowlist, QueueRegistryCur.RegiistryBankruptcy)
-		Me.SortRows(rowlist, QueueRegistryCur.DropBankruptcy)
-		Me.SortRows(rowlist, QueueRegistryCur.MoreCannotBePaid)
-		Me.SortRows(rowlist, QueueRegistryCur.WithdrawnProcedure)
-		Me.SortRows(rowlist, QueueRegistryCur.ExtractedClaimsOther)
+		Me.SortRows(rowlist, DBCommon.CreditorRegistryQueueType.EleventhQueue)
+		Me.SortRows(rowlist, DBCommon.CreditorRegistryQueueType.EleventhProlongQueue)
+		Me.SortRows(rowlist, DBCommon.CreditorRegistryQueueType.TwelfthQueue)
+		Me.SortRows(rowlist, DBCommon.CreditorRegistryQueueType.ThirteenthQueue)
+		Me.SortRows(rowlist, DBCommon.CreditorRegistryQueueType.ThirdQueueWithoutRights)
 		' The remainder is the debt total minus the confirmed payments. For example, 1500 − 400 =
 		' 1100.
 		payment_rest.Value = currdebtsum - paymentsum
@@ -227,7 +227,7 @@ Public Class ERegistryCurrent
 	''' rows follow in their earlier number_line order. Rows whose queue is not one of the five
 	''' passed in are never appended.
 	''' </summary>
-	Private Sub SortRows(ByVal rowlist As List(Of ERegistryCurrentRow), ByVal queue As QueueRegistryCur)
+	Private Sub SortRows(ByVal rowlist As List(Of ERegistryCurrentRow), ByVal queue As DBCommon.CreditorRegistryQueueType)
 		Dim rownumber = 1
 		Dim rows1 =
 				From g In rowlist Where g._claim_row._queue = queue AndAlso Not g._claim_row.Isclaim_dateNull _

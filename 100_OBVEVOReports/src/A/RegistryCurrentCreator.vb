@@ -81,7 +81,7 @@ Namespace Global.A
 
                         End If
                     End If
-                    Me.AppendChild(New E(_format, _Value))
+                    Me.AppendChild(New OBVEVO.Common.CS.Reports.Gartaro.ECell(_format, _Value))
                 Next
             End If
 

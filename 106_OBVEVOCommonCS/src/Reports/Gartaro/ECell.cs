@@ -7,7 +7,7 @@ namespace OBVEVO.Common.CS.Reports.Gartaro
 		/// <summary>
 		/// Ячейка строки с типом и данными
 		/// </summary>
-		internal class ECell: Element
+		public class ECell: Element
 		{
 			protected string typeName;
 			protected string dataValue;
