@@ -15,7 +15,7 @@ Public Class EDeptor : Inherits AMAElement
             res.AddRange(EDeptorRegAddress._ParamIdentities)
             res.AddRange(EDeptorPostAddress._ParamIdentities)
             ' When lj is Nothing, no account ids are added at all.
-            If Not lj Is Nothing Then
+            If Not TagList Is Nothing Then
                 If Contains("Счета.Основной") Then
                     res.AddRange(EDeptorPrimaryAccount._ParamIdentities)
                 End If

@@ -176,6 +176,8 @@ namespace OBVEVO.Reports.CS.ReportLib
             if (!String.IsNullOrEmpty(cell.TextItem) )
             {
                 writer.Write(cell.TextItem);
+                // A cell made with addSpace keeps a space after its text.
+                if (cell.AddSpace) writer.Write(@"&nbsp;");
             }
             else
             {
@@ -241,6 +243,8 @@ namespace OBVEVO.Reports.CS.ReportLib
         public int MergeColumn { get; set; }
         public float ColumnWidth { get; set; }
 
+        public bool AddSpace { get; set; }
+
 
         /// <summary>
         /// Only this overload sets DrawingLine; MergeAllCells comes from mergeCell, and MergeColumn
@@ -260,13 +264,15 @@ namespace OBVEVO.Reports.CS.ReportLib
             ColumnWidth = 0;
         }
 
-        public CellRow(string text, Font font, int bold, int italic, ContentAlignment align, bool drawingAllLines, bool mergeColumn, int mergeRow, float cellWidth, Office.CellRowMergeType mergeType = Office.CellRowMergeType.None)
+        /// <summary>The arguments after the font may be left out (VB callers name contentAligment and addSpace).</summary>
+        public CellRow(string text, Font font, int bold = 0, int italic = 0, ContentAlignment contentAligment = ContentAlignment.TopLeft, bool drawingAllLines = true, bool mergeColumn = false, int mergeRow = 0, float cellWidth = 0, Office.CellRowMergeType mergeType = Office.CellRowMergeType.None, bool addSpace = false)
         {
             TextItem = text;
             FontItem = font;
             BoldTextItem = bold;
             ItalicTextItem = italic;
-            Alignment = align;
+            Alignment = contentAligment;
+            AddSpace = addSpace;
             DrawingAllLines = drawingAllLines;
             MergeAllCells = mergeColumn;
             MergeRows = mergeRow;
