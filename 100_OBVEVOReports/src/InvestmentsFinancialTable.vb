@@ -50,7 +50,7 @@ Public Class InvestmentsFinancialTable
         ' Keeps only items in the Investments or Shares group that are both available and on
         ' the balance sheet.
         Dim invList As List(Of ItemListDS.ItemListRow) = ll.ToList().Where(Function(x) (x.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.LongInvestments) OrElse
-            x.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.Shares)) AndAlso x.is_available AndAlso x.at_balance).ToList()
+            x.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.Stock)) AndAlso x.is_available AndAlso x.at_balance).ToList()
 
         FillTextHeader()
 

@@ -57,7 +57,7 @@ Public Class ItemListReportTable
 
         Dim itemlist As New List(Of ItemListDS.ItemListRow)
 
-        Dim list As ItemListDS = ItemListBO.GetItemLisByManprocIdAndGroupId(_manProcId, GetGuid(DBCommon.SystemItemGroups.BankInformation))
+        Dim list As ItemListDS = ItemListBO.GetItemLisByManprocIdAndGroupId(_manProcId, GetGuid(DBCommon.SystemItemGroups.CashAssets))
 
         If ((list IsNot Nothing) AndAlso list.ItemList.Any()) Then
             ' From the bank-information group only deposit rows (type6 = DepositType) are
