@@ -128,4 +128,9 @@ Partial Public Class InventoryTable
         Return currentFilesPath
     End Function
 
+    ''' <summary>The files put into the letter (the documents of its folder), by name.</summary>
+    Private Shared Sub GetDocuments(ByVal folder As String)
+        documents = IO.Directory.GetFiles(folder).Select(Function(file) IO.Path.GetFileName(file)).OrderBy(Function(name) name).ToList()
+    End Sub
+
 End Class

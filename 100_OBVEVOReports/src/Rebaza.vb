@@ -204,7 +204,7 @@ Public MustInherit Class EDeptorAddress
     ''' </summary>
     Protected Overloads Sub EvalAddress(ByVal context As Object, ByVal colName As String)
         ' MyEval runs on every call, even when the column is then skipped.
-        MyEval(context)
+        InitAttributes(Me, context)
         If TypeOf context Is BaseGenerator Then
             Dim bc As BaseGenerator
             bc = context

@@ -32,7 +32,7 @@ Public Class LightLookupState : Inherits BaseState : Implements ILookupState
     End Property
 
     'Возвращает выбранные строки; при getIncludingAnalytics - строки пакета, если они есть
-    Public ReadOnly Property SelectRows(getIncludingAnalytics As Boolean) As ArrayList
+    Public ReadOnly Property SelectRows(getIncludingAnalytics As Boolean) As ArrayList Implements ILookupState.SelectRows
         Get
             ' Package rows win only when requested and non-empty. Nothing is returned only when
             ' the grid has no SelectedRows collection.

@@ -144,7 +144,7 @@ Namespace Lookup.StandartLookup
         ''' alone, then the grid's selected rows. Nothing is returned only when the grid has no
         ''' selection collection.
         ''' </summary>
-        Public ReadOnly Property SelectRows(ByVal getIncludingAnalytics As Boolean) As ArrayList
+        Public ReadOnly Property SelectRows(ByVal getIncludingAnalytics As Boolean) As ArrayList Implements ILookupState.SelectRows
             Get
                 If getIncludingAnalytics AndAlso PackageRows.Count > 0 Then
                     Return PackageRows
