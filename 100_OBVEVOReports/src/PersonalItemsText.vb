@@ -376,7 +376,7 @@ Public Class PersonalItemsText
         Dim strIdentity As String = String.Empty
         ' A storage place gives an address. Otherwise the credit institution is used, with the
         ' contract appended only when the institution is known.
-        If propertyItem.StorageType = ValueableStorageType.Place Then
+        If propertyItem.StorageType = ValueableStorageType.Address Then
             strIdentity = GetText(propertyItem.StorageAddress?.FullAddress)
         Else
             strIdentity = GetText(propertyItem.StorageCreditInstitution)
@@ -444,9 +444,9 @@ Public Class PersonalItemsText
         Return If(propertyItem.IsSold, " (объект продан)", String.Empty) & GetTextHelper(DirectCast(propertyItem, BasePropertyItem))
     End Function
     Private Function GetTextHelper4(propertyItem As DebtorsDebtItem) As String
-        ' This overwrites IsSold from the receivable status, so an annulled receivable is
+        ' This overwrites IsSold from the receivable status, so a sold receivable is
         ' reported as "объект продан". The flag is changed on the item itself.
-        propertyItem.IsSold = CBool(propertyItem.AccountsReceivableStatus = AccountsReceivableStatuses.Аннул)
+        propertyItem.IsSold = CBool(propertyItem.AccountsReceivableStatus = AccountsReceivableStatuses.Sold)
         ' The notes come out in this order: not included, then sold, then excluded. The cast
         ' picks the PersonalPropertySale overload so the sold note is added.
         Return If(propertyItem.NotIncluded, " (объект не включен в конкурсную массу)", String.Empty) & GetTextHelper(DirectCast(propertyItem, PersonalPropertySale))
