@@ -21,7 +21,7 @@ Partial Public MustInherit Class BaseGenerator
 
     Private gg As ILog
 
-    Public Shared TimeProvider As ITimeProvider
+    Public Shared TimeProvider As ITimeProvider = New SimpleTimeProvider()
 
 #Region "Implementation"
 
