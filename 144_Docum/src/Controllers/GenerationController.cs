@@ -1,3 +1,4 @@
+extern alias Reports;
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -14,8 +15,7 @@ using Docum.Extensions;
 using OBVEVO.Reports.CS.ReportLib.Model;
 using log4net;
 using OpenXmlPowerTools;
-using OBVEVO.Data.DocumentDS;
-using OBVEVO.Reports;
+using Reports::OBVEVO.Reports;
 using OBVEVO.Reports.CS.ReportLib;
 
 namespace Docum.Controllers
@@ -207,7 +207,7 @@ namespace Docum.Controllers
         /// <summary>
         /// Генерация актуализированного документа 
         /// </summary>
-        public static string GenerateDocumentFromDocx(DocumentRow documentRow, BaseGenerator gen, bool isShowManagerSign = true)
+        public static string GenerateDocumentFromDocx(OBVEVO.Data.DocumentDS.DocumentRow documentRow, BaseGenerator gen, bool isShowManagerSign = true)
         {
             try
             {
