@@ -440,6 +440,24 @@ Partial Public MustInherit Class BaseGenerator
 
 #Region "Output of an HTML template"
 
+    ''' <summary>The pictures of an HTML document, in the order their tags were made (for its manifest).</summary>
+    Protected ImageFiles As New ArrayList()
+
+    ''' <summary>The main document a footer document links back to (GenerationBO.GenerateFooter).</summary>
+    Public FooterLinkName As String
+
+    ''' <summary>The manager's logo written into the support folder, and the tag that shows it.</summary>
+    Public Function GetNewlogoValue() As String
+        Return GeneratorUtil.WriteLogo(ManagerID, SupportFolderName, ImageFiles)
+    End Function
+
+    ''' <summary>The tag that shows a picture of the support folder in the document.</summary>
+    Protected Function CreateImageTag(ByVal imageFileName As String, ByVal width As Integer, ByVal height As Integer) As String
+        Return GeneratorUtil.CreateImageTag(imageFileName, width, height, ImageFiles, SupportFolderName)
+    End Function
+
+
+
     ''' <summary>
     ''' The document as the template's XSLT writes it from the parameters (PrepareParameters runs
     ''' first when nobody called it), with the XML it was written from. The progress starts with
@@ -449,6 +467,8 @@ Partial Public MustInherit Class BaseGenerator
         RaiseEvent DocumentGeneratorInit(Me, New DocumentGeneratorInitEventArgs(StepCount()))
         Try
             Dim dom As XmlDocument = CreateDocument()
+            GeneratorUtil.WriteLogo(ManagerID, SupportFolderName, New ArrayList())
+            GeneratorUtil.WriteImageManifest(ImageFiles, DocumentID, SupportFolderName, SupportFolderName)
             RaiseStepEvent()
             Dim headerCopy As String = CopyHeaderTemplate()
             RaiseStepEvent()
@@ -496,7 +516,7 @@ Partial Public MustInherit Class BaseGenerator
     ''' element per parameter, one step each.
     ''' </summary>
     Public Function CreateDocument() As XmlDocument
-        Dim dom As XmlDocument = GeneratorUtil.CreateXmlHeader(SupportFolderName, DocumentID)
+        Dim dom As XmlDocument = GeneratorUtil.CreateXmlHeader(If(String.IsNullOrEmpty(FooterLinkName), SupportFolderName, FooterLinkName), DocumentID)
         Dim root As XmlNode = GeneratorUtil.GetXmlHeaderRoot(dom)
         If _headerDocumentId <> Guid.Empty Then root.AppendChild(XmlUtils.NewParamNode(dom, "header", "tmp://" & HeaderTemplateCopyName))
         root.AppendChild(XmlUtils.NewParamNode(dom, "document_id", Util.ConvertGuidToLong(DocumentID).ToString()))

@@ -60,8 +60,8 @@ Namespace BO
                                                                        rw.document_name,
                                                                        content,
                                                                        Nothing,
-                                                                       Domain.Logs.ActionType.GenerationDocument,
-                                                                       Domain.Logs.SectionType.Document,
+                                                                       Domain.Logs.ActionType.GenerateDocument,
+                                                                       Domain.Logs.SectionType.Documents,
                                                                        "Document")
                 End If
             End If
