@@ -82,7 +82,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 
 			// Allows one server instance, so only one client can connect; the client has to use
 			// this pipe name.
-			pipeServer = new NamedPipeServerStream("AMABackgroundTasksConsoleApp", PipeDirection.InOut, 1, PipeTransmissionMode.Byte, PipeOptions.Asynchronous);
+			pipeServer = new NamedPipeServerStream(BackgroundTasksPipeMessage.PIPE_NAME, PipeDirection.InOut, 1, PipeTransmissionMode.Byte, PipeOptions.Asynchronous);
 
 			// Has to be set before any database access, which begins only after a client sends
 			// DoBackgroundRunner.

@@ -8,12 +8,12 @@ namespace OBVEVO.Domain.BackgroundTasks
         /// <summary>
         /// Имя исполняемого файла консоли.
         /// </summary>
-        public const string APP_NAME_EXE = @"GARTARO.BackgroundTasks.ConsoleApp.exe";
+        public const string APP_NAME_EXE = @"AMA.BackgroundTasks.ConsoleApp.exe";
         
         /// <summary>
         /// Имя пайпа для обмена между консолью и родителем.
         /// </summary>
-        public const string PIPE_NAME = @"GARTAROBackgroundTasksConsoleApp";
+        public const string PIPE_NAME = @"AMABackgroundTasksConsoleApp";
 
         /// <summary>
         /// Тип события

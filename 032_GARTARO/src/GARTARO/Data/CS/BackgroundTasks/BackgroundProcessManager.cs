@@ -78,7 +78,7 @@ namespace GARTARO.Data.CS.BackgroundTasks
         public static bool BackgroundTasksIsRunning()
         {
             var runningProcesses =
-                Process.GetProcessesByName(Path.GetFileNameWithoutExtension("AMA.BackgroundTasks.ConsoleApp.exe"));
+                Process.GetProcessesByName(Path.GetFileNameWithoutExtension(BackgroundTasksPipeMessage.APP_NAME_EXE));
             // This is true only when a worker process with this name is running and this
             // application holds an instance. A worker started elsewhere does not count on its own.
             return runningProcesses.Length > 0 && Instance != null;
@@ -115,7 +115,7 @@ namespace GARTARO.Data.CS.BackgroundTasks
             _info = info;
             _bridge = bridge;
 
-            const string exeName = "AMA.BackgroundTasks.ConsoleApp.exe";
+            const string exeName = BackgroundTasksPipeMessage.APP_NAME_EXE;
 
             var existingProcesses = Process.GetProcessesByName(Path.GetFileNameWithoutExtension(exeName));
 
@@ -154,7 +154,7 @@ namespace GARTARO.Data.CS.BackgroundTasks
             {
                 _pipeClient = new NamedPipeClientStream(
                     ".",
-                    "AMABackgroundTasksConsoleApp",
+                    BackgroundTasksPipeMessage.PIPE_NAME,
                     PipeDirection.InOut,
                     PipeOptions.Asynchronous
                 );
