@@ -90,7 +90,7 @@ namespace MeetingEstimates
 
 					// создаём задачу
 					var backgroundTask = BackgroundTasksController.NewInfo(userRow.user_id, 
-                                                                           TaskOperationType.OutgoingCorrespondenceToCreditors,
+                                                                           TaskOperationType.SendingReportToCreditorsViaEmail,
                                                                            BackgroundTasksController.ConvertTo(massReportAction, ReportStatus.ReadyForEmail));
 					// Marking the reports and inserting the task commit together, so a failure
 					// leaves no report flagged without a task.

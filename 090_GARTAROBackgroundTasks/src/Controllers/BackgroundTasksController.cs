@@ -52,7 +52,7 @@ namespace GARTARO.BackgroundTasks.Controllers
                 AuthorId = authorId,
                 TaskDateStart = DateTime.Now,
                 TaskCurrentStatus = TaskCurrentStatusType.Waiting,
-                TaskOperationType = TaskOperationType.GenerationReportAUV2,
+                TaskOperationType = TaskOperationType.GenerationReportAU,
                 TaskOperationJson = JsonConvert.SerializeObject(generationReportAU),
                 TaskPlannedCompletionTime = generationReportAU.ManagerProcedures.Count * 5
             };
