@@ -40,6 +40,8 @@ public class ReportPackagerTests : IClassFixture<GartaroDatabase>
             Assert.StartsWith("VERSION;", Text("SystemTable.txt").TrimStart('\uFEFF'));
             Assert.Contains("<DBNAME>" + _db.Name + "</DBNAME>", Text("_APPDATA_settings.config"));
             Assert.Contains("copy settings.config", Text("CopyLogs.txt"));
+            // The table counts run one after another on the connection the table dumps used.
+            Assert.Contains("ActionList 0", Text("StatDB.txt"));
         }
         // The reports' own folder is removed once packed.
         Assert.Equal(new[] { "diagnostic.zip" }, Directory.GetFileSystemEntries(temp).Select(Path.GetFileName).ToArray());

@@ -21,7 +21,7 @@ namespace Configuration
             DB.OpenDatabaseConnectionBySettingsConfig(false);
             IDbCommand command = DB.g_Connection.CreateCommand();
             command.CommandText = query;
-            IDataReader reader = command.ExecuteReader();
+            using IDataReader reader = command.ExecuteReader();
             if (reader != null)
             {
                 while (reader.Read())

@@ -79,13 +79,13 @@ namespace Reporting
 
         /// <summary>
         /// Returns only the first row, its fields joined by single spaces, or an empty string when
-        /// there is no row; the command and reader are never disposed here.
+        /// there is no row; the reader is closed on return, so the next query can use the connection.
         /// </summary>
         public string QueryRowText(string query)
         {
             IDbCommand command = DB.g_Connection.CreateCommand();
             command.CommandText = query;
-            IDataReader reader = command.ExecuteReader();
+            using IDataReader reader = command.ExecuteReader();
             // A table with no rows still yields one row from Count(*), so an empty result means
             // the reader itself failed to produce a row.
             if (reader == null || !reader.Read())
