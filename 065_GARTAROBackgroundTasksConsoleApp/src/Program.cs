@@ -85,7 +85,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 			pipeServer = new NamedPipeServerStream(BackgroundTasksPipeMessage.PIPE_NAME, PipeDirection.InOut, 1, PipeTransmissionMode.Byte, PipeOptions.Asynchronous);
 
 			// Has to be set before any database access, which begins only after a client sends
-			// DoBackgroundRunner.
+			// RunTasksWorker.
 			DbConnectionUtils.SetDbConnectionFactory(() => new BackgroundTasksSettingsDbConnection());
 
 			// Запускаем в фоне, чтобы не блокировать Main
