@@ -342,6 +342,16 @@ Namespace BO
             Call New BOQuery().Run("UPDATE Deptor SET category = NULL WHERE deptor_id = @p0", deptorId)
         End Sub
 
+        ''' <summary>
+        ''' Brings the manager's data back to his licence data: the procedures of the debtors the
+        ''' correction journal names (ManagerBO.MakeCorrectionJournal) are deleted with all they hold.
+        ''' </summary>
+        Public Shared Sub RestoreDeptors(ByVal managerId As Guid, ByVal journal As CorrectionInfo)
+            For Each entry As CorrectionInfo.Entry In journal.Deptors
+                ManagerProcedureBO.CascadeDelete(managerId, entry.ProcedureId, entry.DeptorId)
+            Next
+        End Sub
+
         Public Shared Sub Delete(ByVal deptorId As Guid)
             Dim ds As DeptorDS = GetById(deptorId)
             For Each row As DeptorRow In ds.Deptor.ToList()

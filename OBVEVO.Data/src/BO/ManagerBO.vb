@@ -226,6 +226,126 @@ Namespace BO
             Return ContactBO.Create(ds, transaction)
         End Function
 
+#Region "Licence data"
+
+        ''' <summary>What ValidateAMABeforeRunning finds: whether the database suits a licence other than the full one.</summary>
+        Public Class NonFullLicenceCheckResult
+            Public Property IsValid As Boolean = True
+        End Class
+
+        ''' <summary>
+        ''' The record of a manager the licence names: the manager with this name (created with a
+        ''' user of the default password when there is none) and the login of its user. With a
+        ''' debtor limit the debtors of its procedures are written into its licence data
+        ''' (ManagerDeptor).
+        ''' </summary>
+        Public Shared Function CreateManagerRecord(ByVal firstName As String, ByVal middleName As String, ByVal lastName As String, ByVal efrsbNumber As String, ByVal hasDeptorLimit As Boolean) As GARTARO.ServerLicense.Models.create_manager_record
+            Dim result As New GARTARO.ServerLicense.Models.create_manager_record() With {.login = String.Empty, .manager_id = String.Empty}
+            BOQuery.InTransaction(Nothing,
+                Sub(tr)
+                    Dim ds As New ManagerDS()
+                    Adapter(tr).FillByName(ds.Manager, firstName, middleName, lastName)
+                    Dim row As ManagerDS.ManagerRow = ds.Manager.FirstOrDefault()
+                    If row Is Nothing Then
+                        row = NewManagerRow(ds)
+                        row.firstname = firstName
+                        row.middlename = middleName
+                        row.lastname = lastName
+                        If Not String.IsNullOrEmpty(efrsbNumber) Then row.elrolor_regnum = efrsbNumber
+                        ds.Manager.AddManagerRow(row)
+                        CreateEnterprise(ds, tr)
+                    End If
+                    Dim query As New BOQuery(tr)
+                    Dim login As Object = query.Value("SELECT login FROM UserList WHERE manager_id = @p0 ORDER BY login LIMIT 1", row.manager_id)
+                    If login Is Nothing Then
+                        Dim users As New UserDS()
+                        Dim user As UserDS.UserRow = UserBO.NewContactRow(users)
+                        user.login = GetManagerName(row, True)
+                        user.fullname = GetManagerName(row)
+                        user.password = Util.ComputeHashValue(Settings.Instance.DefaultUserPassword)
+                        user.manager_id = row.manager_id
+                        user.accesslevel = 1
+                        users.User.AddUserRow(user)
+                        UserBO.Create(users, tr)
+                        login = user.login
+                    End If
+                    If hasDeptorLimit Then
+                        query.Run("INSERT INTO ManagerDeptor (manager_id, deptor_id) SELECT DISTINCT @p0, MP.deptor_id FROM ManagerProcedure AS MP " &
+                                  "WHERE MP.manager_id = @p1 AND MP.deptor_id IS NOT NULL AND NOT EXISTS (SELECT 1 FROM ManagerDeptor AS MD WHERE MD.manager_id = @p2 AND MD.deptor_id = MP.deptor_id)",
+                                  row.manager_id, row.manager_id, row.manager_id)
+                    End If
+                    result.login = Convert.ToString(login)
+                    result.manager_id = row.manager_id.ToString()
+                End Sub)
+            Return result
+        End Function
+
+        ''' <summary>True when the manager has procedures and his licence data (ManagerDeptor) holds none of their debtors.</summary>
+        Public Shared Function IsDeptorInfoEmpty(ByVal row As ManagerDS.ManagerRow) As Boolean
+            Return Convert.ToInt64(New BOQuery().Value("SELECT COUNT(*) FROM ManagerDeptor WHERE manager_id = @p0", row.manager_id)) = 0 AndAlso
+                ManagerProcedureBO.ContainsManager(row.manager_id)
+        End Function
+
+        ''' <summary>True when every debtor of the manager's procedures stands in his licence data (ManagerDeptor).</summary>
+        Public Shared Function IsDeptorInfoCorrect(ByVal managerId As Guid) As Boolean
+            Return MakeCorrectionJournal(managerId).Deptors.Count = 0
+        End Function
+
+        ''' <summary>The procedures of the manager whose debtors his licence data (ManagerDeptor) lacks.</summary>
+        Public Shared Function MakeCorrectionJournal(ByVal managerId As Guid) As CorrectionInfo
+            Dim table As New DataTable()
+            Call New BOQuery().Fill(table,
+                "SELECT MP.deptor_id, MP.procedure_id, D.name FROM ManagerProcedure AS MP LEFT JOIN Deptor AS D ON D.deptor_id = MP.deptor_id " &
+                "WHERE MP.manager_id = @p0 AND MP.deptor_id IS NOT NULL AND NOT EXISTS (SELECT 1 FROM ManagerDeptor AS MD WHERE MD.manager_id = @p1 AND MD.deptor_id = MP.deptor_id) " &
+                "ORDER BY D.name", managerId, managerId)
+            Dim journal As New CorrectionInfo(managerId)
+            For Each row As DataRow In table.Rows
+                journal.Deptors.Add(New CorrectionInfo.Entry(CType(row("deptor_id"), Guid), CType(row("procedure_id"), Guid), Convert.ToString(row("name"))))
+            Next
+            Return journal
+        End Function
+
+        ''' <summary>Whether the database may be opened without the full licence: every manager's debtors stand in his licence data.</summary>
+        Public Shared Function ValidateAMABeforeRunning() As NonFullLicenceCheckResult
+            Return New NonFullLicenceCheckResult() With {.IsValid = GetAll().Manager.All(Function(row) IsDeptorInfoCorrect(row.manager_id))}
+        End Function
+
+#End Region
+
+    End Class
+
+    ''' <summary>
+    ''' The procedures of the debtors a manager's licence data lacks (ManagerBO.MakeCorrectionJournal),
+    ''' which DeptorBO.RestoreDeptors takes out of the database.
+    ''' </summary>
+    Public Class CorrectionInfo
+
+        Public Class Entry
+            Public ReadOnly DeptorId As Guid
+            Public ReadOnly ProcedureId As Guid
+            Public ReadOnly Name As String
+
+            Public Sub New(ByVal deptorId As Guid, ByVal procedureId As Guid, ByVal name As String)
+                Me.DeptorId = deptorId
+                Me.ProcedureId = procedureId
+                Me.Name = name
+            End Sub
+        End Class
+
+        Public ReadOnly ManagerId As Guid
+        Public ReadOnly Deptors As New List(Of Entry)
+
+        Public Sub New(ByVal managerId As Guid)
+            Me.ManagerId = managerId
+        End Sub
+
+        ''' <summary>Writes a line per procedure to be removed: the debtor's name.</summary>
+        Public Sub FormatJournal(ByVal text As System.Text.StringBuilder)
+            For Each entry As Entry In Deptors
+                text.Append("Будет удалена процедура должника: ").Append(entry.Name).Append(vbCrLf)
+            Next
+        End Sub
+
     End Class
 
 End Namespace

@@ -339,6 +339,15 @@ Namespace BO
                 Select(Function(id) New ItemList(ProcedureBO.GetProcedureName(id), id)).ToList()
         End Function
 
+        ''' <summary>Gives every procedure the states of the actions of its type that it lacks (ActionStatusBO.InsertActionStatuses), each procedure in one transaction.</summary>
+        Public Shared Sub RecreateActionForAllProcedures()
+            For Each procedure As ManagerProcedureDS.ManagerProcedureRow In GetAll().ManagerProcedure
+                Dim manProcId As Guid = procedure.manproc_id
+                Dim actions As ActionDS = ActionBO.GetByProcedureId(procedure.procedure_id)
+                BOQuery.InTransaction(Nothing, Sub(tr) ActionStatusBO.InsertActionStatuses(tr, actions, manProcId))
+            Next
+        End Sub
+
         ''' <summary>
         ''' Deletes a procedure with everything kept for it (claims and their history, accounts and
         ''' their operations, meetings, mail, documents, actions, property …) in one transaction.

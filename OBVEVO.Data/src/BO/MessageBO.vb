@@ -161,6 +161,22 @@ Namespace BO
             CheckDecrees(procedures, debtors, userId, objectType, "На ЕФРСБ опубликован судебный акт об утверждении управляющего", connection, day)
         End Sub
 
+        ''' <summary>
+        ''' The EFRSB trade results about the procedures' debtors published since a day that declare
+        ''' the trade failed (fewer than two bids admitted), each once.
+        ''' </summary>
+        Public Shared Sub CheckNewMessageInvalidDeal(ByVal procedures As ManagerProcedureDS, ByVal debtors As DeptorDS, ByVal userId As Guid, ByVal connection As IDbConnection, ByVal day As Date)
+            For Each procedure As ManagerProcedureDS.ManagerProcedureRow In procedures.ManagerProcedure
+                Dim results As New DataTable()
+                Call New BOQuery(Nothing, connection).Fill(results, "SELECT message_guid, publish_date FROM ElrolorMessages WHERE debtor_id = @p0 AND message_type = @p1 AND publish_date >= @p2 AND message_guid IS NOT NULL AND body ILIKE @p3",
+                                                         procedure.deptor_id, "TradeResult", day, "%несостоявш%")
+                For Each result As DataRow In results.Rows
+                    Add(connection, userId, DBCommon.MessageObjectType.Elrolor, DirectCast(result("message_guid"), Guid),
+                        String.Format("На ЕФРСБ опубликовано сообщение о признании торгов несостоявшимися {0:dd.MM.yyyy} — {1}", result("publish_date"), DebtorName(debtors, procedure.deptor_id)), False)
+                Next
+            Next
+        End Sub
+
         ''' <summary>A citizen's sale of property without a held creditors' meeting gets the reminder of its first meeting; a held one takes it away.</summary>
         Public Shared Sub CheckFirstMeetingForRi(ByVal procedure As ManagerProcedureDS.ManagerProcedureRow, ByVal debtor As DeptorDS.DeptorRow, ByVal userId As Guid, ByVal connection As IDbConnection)
             If Not OfTypes(procedure, DBCommon.ManagerProcedureType.PropertyRealization) Then Return

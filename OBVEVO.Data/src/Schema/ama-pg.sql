@@ -1864,3 +1864,10 @@ CREATE FUNCTION iif(condition boolean, if_true anyelement, if_false anyelement) 
 -- A worker's SNILS (032's WorkerDAO writes it beside WorkerBO's rows).
 ALTER TABLE Worker ADD COLUMN snils text;
 
+
+-- ===== BO part B (2): filters saved per user ======================================================
+-- The lists' filters a user saved (FilterStorageBO: GARTARO.Filters UserFilter, zipped).
+CREATE TABLE FilterStorage (
+    user_id uuid PRIMARY KEY,
+    filters bytea
+);
