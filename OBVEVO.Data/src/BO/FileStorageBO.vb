@@ -207,6 +207,8 @@ Namespace BO
         ''' <summary>
         ''' Renames the procedure folders of a debtor (open and archived, of every manager) from
         ''' the old name to the new one after the debtor was renamed; the count of folders renamed.
+        ''' A folder of the new name that is there already, or a move that fails, stops it with a
+        ''' DebtorFolderRenameException.
         ''' </summary>
         Public Shared Function RenameDebtorFolders(ByVal deptorId As Guid, ByVal oldName As String, ByVal newName As String, Optional ByVal transaction As IDbTransaction = Nothing) As Integer
             Dim count As Integer = 0
@@ -217,10 +219,14 @@ Namespace BO
                 For Each parent As String In {managerFolder, Path.Combine(managerFolder, ArchiveFolder)}
                     Dim source As String = Path.Combine(parent, oldFolder)
                     Dim target As String = Path.Combine(parent, newFolder)
-                    If Directory.Exists(source) AndAlso Not Directory.Exists(target) Then
+                    If Not Directory.Exists(source) Then Continue For
+                    If Directory.Exists(target) Then Throw New DebtorFolderRenameException(source, target, Nothing)
+                    Try
                         Directory.Move(source, target)
-                        count += 1
-                    End If
+                    Catch ex As Exception
+                        Throw New DebtorFolderRenameException(source, target, ex)
+                    End Try
+                    count += 1
                 Next
             Next
             Return count
