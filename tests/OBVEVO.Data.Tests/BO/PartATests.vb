@@ -119,6 +119,35 @@ Public Class PartATests
     End Sub
 
     <Fact>
+    Public Sub LicensedManagerIsRecordedOnceAndProceduresOfDebtorsHisLicenceDataLacksAreTakenOut()
+        Dim managerId = NewManager("Петров", "Пётр", "Петрович")
+        Dim kept = NewProcedure(managerId, "ООО ""Ромашка""", DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim manager = ManagerBO.GetById(managerId).Manager(0)
+        Assert.True(ManagerBO.IsDeptorInfoEmpty(manager))
+
+        Dim record = ManagerBO.CreateManagerRecord("Пётр", "Петрович", "Петров", "123", True)
+        Assert.Equal(managerId.ToString(), record.manager_id)
+        Assert.Equal(managerId, UserBO.GetByLogin(record.login).User.Single().manager_id)
+        Assert.Equal(record.login, ManagerBO.CreateManagerRecord("Пётр", "Петрович", "Петров", "123", True).login)
+        Assert.Equal(1, UserBO.GetAll().User.Count)
+        Assert.False(ManagerBO.IsDeptorInfoEmpty(manager))
+        Assert.True(ManagerBO.ValidateAMABeforeRunning().IsValid)
+
+        Dim added = NewProcedure(managerId, "ООО ""Лютик""", DBCommon.ManagerProcedureType.ObservationNew)
+        Assert.False(ManagerBO.IsDeptorInfoCorrect(managerId))
+        Assert.False(ManagerBO.ValidateAMABeforeRunning().IsValid)
+        Dim journal = ManagerBO.MakeCorrectionJournal(managerId)
+        Dim text As New System.Text.StringBuilder()
+        journal.FormatJournal(text)
+        Assert.Contains("Лютик", text.ToString())
+        Assert.DoesNotContain("Ромашка", text.ToString())
+
+        DeptorBO.RestoreDeptors(managerId, journal)
+        Assert.True(ManagerBO.IsDeptorInfoCorrect(managerId))
+        Assert.Equal({kept.manproc_id}, ManagerProcedureBO.GetByManagerId(managerId).ManagerProcedure.Select(Function(p) p.manproc_id))
+    End Sub
+
+    <Fact>
     Public Sub ManagersProceduresAreListedWithTheirDebtorsAndOnlyOpenOnesWhenAsked()
         Dim managerId = NewManager("Петров", "Пётр", "Петрович")
         Dim other = NewManager("Сидоров", "Семён", "Семёнович")
