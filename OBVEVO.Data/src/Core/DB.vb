@@ -66,6 +66,20 @@ Public Module DB
         End Select
     End Function
 
+    ''' <summary>A new, closed connection to a PostgreSQL database given by its server, port, name, user, password and SSL.</summary>
+    Public Function GetPostgresqlConnection(ByVal server As String, ByVal port As String, ByVal database As String, ByVal user As String, ByVal password As String, ByVal ssl As Boolean) As IDbConnection
+        Dim builder As New NpgsqlConnectionStringBuilder() With {.Host = server, .Database = database, .Username = user, .Password = password,
+            .SslMode = If(ssl, SslMode.Require, SslMode.Disable), .CommandTimeout = 0}
+        Dim number As Integer
+        If Integer.TryParse(port, number) Then builder.Port = number
+        Return New NpgsqlConnection(builder.ToString())
+    End Function
+
+    ''' <summary>Makes the program work on a local copy of the MS Access database (the settings' REPLICADBPATH).</summary>
+    Public Sub SetLocalDBPath(ByVal dbPath As String)
+        Settings.Instance.SetLocalDBPath(dbPath)
+    End Sub
+
     Public Function GetMSAccessConnection(ByVal dbPath As String, Optional ByVal compactMode As Boolean = False) As IDbConnection
         Return New OleDbConnection(GetMSAccessConnectionString(dbPath, compactMode))
     End Function
