@@ -3,15 +3,6 @@ Imports GARTARO.NameDeclension.Core
 ''' <summary>The reference values and texts of the program's forms.</summary>
 Partial Module DBCommon
 
-    ''' <summary>
-    ''' The kinds of meetings as the debtor's form moves them when the debtor becomes a developer
-    ''' or stops being one (the numbers of BO.AssemblyType: creditors, creditors of a developer).
-    ''' </summary>
-    Public Enum AssemblyType
-        Сreditors = BO.AssemblyType.Creditors
-        Builder = BO.AssemblyType.BuilderCreditors
-    End Enum
-
     ''' <summary>The list text of a security level (SecurityLevelNames); the first for an unknown level.</summary>
     Public Function SecurityLevel(ByVal level As Integer) As String
         Return If(level >= 0 AndAlso level < SecurityLevelTexts.Length, SecurityLevelTexts(level), SecurityLevelTexts(0))
