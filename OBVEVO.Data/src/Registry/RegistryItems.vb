@@ -173,3 +173,20 @@ Public Class RegistryTotalsArgs
     End Sub
 
 End Class
+
+''' <summary>
+''' The five queues of the current (post-petition) claims as CreditorRegistry.queue stores them
+''' (11 to 15), under the names the registry exports and reports give them.
+''' </summary>
+Public Enum QueueRegistryCur As Byte
+    Q11th = 11
+    Q12th = 12
+    Q13th = 13
+    Q14th = 14
+    Q15th = 15
+    FirstQueue = Q11th
+    SecondQueue = Q12th
+    ThirdQueue = Q13th
+    FourthQueue = Q14th
+    FifthQueue = Q15th
+End Enum
