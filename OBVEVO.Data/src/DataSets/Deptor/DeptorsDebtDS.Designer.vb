@@ -693,10 +693,10 @@ Partial Public Class DeptorsDebtDS
                     ByVal DebtNumber As Long,  _
                     ByVal debtor_bankruptcy As String,  _
                     ByVal DebtStatus As Double,  _
-                    ByVal DebtValue As Decimal,  _
+                    ByVal DebtValue As Double,  _
                     ByVal deduct_json As String,  _
                     ByVal ExactDate As Date,  _
-                    ByVal ExactSumm As Decimal,  _
+                    ByVal ExactSumm As Double,  _
                     ByVal fedresurs_class_json As String,  _
                     ByVal has_pinned_file As Boolean,  _
                     ByVal has_request As Boolean,  _
@@ -717,8 +717,8 @@ Partial Public Class DeptorsDebtDS
                     ByVal recepients_to_pro As Boolean,  _
                     ByVal region_code As String,  _
                     ByVal sold_contract_number As String,  _
-                    ByVal sum_debited As Decimal,  _
-                    ByVal sum_exacted As Decimal,  _
+                    ByVal sum_debited As Double,  _
+                    ByVal sum_exacted As Double,  _
                     ByVal sum_repaid_debtor As Double,  _
                     ByVal Summ As Double,  _
                     ByVal WriteBase As String,  _
@@ -854,13 +854,13 @@ Partial Public Class DeptorsDebtDS
             Me.Columns.Add(Me.columndebtor_bankruptcy)
             Me.columnDebtStatus = New System.Data.DataColumn("DebtStatus", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnDebtStatus)
-            Me.columnDebtValue = New System.Data.DataColumn("DebtValue", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnDebtValue = New System.Data.DataColumn("DebtValue", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnDebtValue)
             Me.columndeduct_json = New System.Data.DataColumn("deduct_json", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndeduct_json)
             Me.columnExactDate = New System.Data.DataColumn("ExactDate", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnExactDate)
-            Me.columnExactSumm = New System.Data.DataColumn("ExactSumm", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnExactSumm = New System.Data.DataColumn("ExactSumm", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnExactSumm)
             Me.columnfedresurs_class_json = New System.Data.DataColumn("fedresurs_class_json", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnfedresurs_class_json)
@@ -902,9 +902,9 @@ Partial Public Class DeptorsDebtDS
             Me.Columns.Add(Me.columnregion_code)
             Me.columnsold_contract_number = New System.Data.DataColumn("sold_contract_number", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsold_contract_number)
-            Me.columnsum_debited = New System.Data.DataColumn("sum_debited", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnsum_debited = New System.Data.DataColumn("sum_debited", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsum_debited)
-            Me.columnsum_exacted = New System.Data.DataColumn("sum_exacted", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnsum_exacted = New System.Data.DataColumn("sum_exacted", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsum_exacted)
             Me.columnsum_repaid_debtor = New System.Data.DataColumn("sum_repaid_debtor", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsum_repaid_debtor)
@@ -1309,10 +1309,10 @@ Partial Public Class DeptorsDebtDS
             End Set
         End Property
         
-        Public Property DebtValue() As Decimal
+        Public Property DebtValue() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsDebt.DebtValueColumn),Decimal)
+                    Return CType(Me(Me.tableDeptorsDebt.DebtValueColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1348,10 +1348,10 @@ Partial Public Class DeptorsDebtDS
             End Set
         End Property
         
-        Public Property ExactSumm() As Decimal
+        Public Property ExactSumm() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsDebt.ExactSummColumn),Decimal)
+                    Return CType(Me(Me.tableDeptorsDebt.ExactSummColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1621,10 +1621,10 @@ Partial Public Class DeptorsDebtDS
             End Set
         End Property
         
-        Public Property sum_debited() As Decimal
+        Public Property sum_debited() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsDebt.sum_debitedColumn),Decimal)
+                    Return CType(Me(Me.tableDeptorsDebt.sum_debitedColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1634,10 +1634,10 @@ Partial Public Class DeptorsDebtDS
             End Set
         End Property
         
-        Public Property sum_exacted() As Decimal
+        Public Property sum_exacted() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsDebt.sum_exactedColumn),Decimal)
+                    Return CType(Me(Me.tableDeptorsDebt.sum_exactedColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -289,7 +289,7 @@ Partial Public Class DeptorsPropertyDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddDeptorsPropertyRow(ByVal manproc_id As System.Guid, ByVal PropName As String, ByVal PropNote As String, ByVal PropNumber As Integer, ByVal PropOwner As String, ByVal PropPriceBalance As Decimal, ByVal PropPriceEstimation As Decimal, ByVal PropPricePermanent As Decimal) As DeptorsPropertyRow
+        Public Overloads Function AddDeptorsPropertyRow(ByVal manproc_id As System.Guid, ByVal PropName As String, ByVal PropNote As String, ByVal PropNumber As Integer, ByVal PropOwner As String, ByVal PropPriceBalance As Double, ByVal PropPriceEstimation As Double, ByVal PropPricePermanent As Double) As DeptorsPropertyRow
             Dim rowDeptorsPropertyRow As DeptorsPropertyRow = CType(Me.NewRow,DeptorsPropertyRow)
             rowDeptorsPropertyRow.ItemArray = New Object() {manproc_id, PropName, PropNote, PropNumber, PropOwner, PropPriceBalance, PropPriceEstimation, PropPricePermanent}
             Me.Rows.Add(rowDeptorsPropertyRow)
@@ -330,11 +330,11 @@ Partial Public Class DeptorsPropertyDS
             Me.Columns.Add(Me.columnPropNumber)
             Me.columnPropOwner = New System.Data.DataColumn("PropOwner", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnPropOwner)
-            Me.columnPropPriceBalance = New System.Data.DataColumn("PropPriceBalance", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnPropPriceBalance = New System.Data.DataColumn("PropPriceBalance", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnPropPriceBalance)
-            Me.columnPropPriceEstimation = New System.Data.DataColumn("PropPriceEstimation", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnPropPriceEstimation = New System.Data.DataColumn("PropPriceEstimation", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnPropPriceEstimation)
-            Me.columnPropPricePermanent = New System.Data.DataColumn("PropPricePermanent", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnPropPricePermanent = New System.Data.DataColumn("PropPricePermanent", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnPropPricePermanent)
         End Sub
         
@@ -480,10 +480,10 @@ Partial Public Class DeptorsPropertyDS
             End Set
         End Property
         
-        Public Property PropPriceBalance() As Decimal
+        Public Property PropPriceBalance() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsProperty.PropPriceBalanceColumn),Decimal)
+                    Return CType(Me(Me.tableDeptorsProperty.PropPriceBalanceColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -493,10 +493,10 @@ Partial Public Class DeptorsPropertyDS
             End Set
         End Property
         
-        Public Property PropPriceEstimation() As Decimal
+        Public Property PropPriceEstimation() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsProperty.PropPriceEstimationColumn),Decimal)
+                    Return CType(Me(Me.tableDeptorsProperty.PropPriceEstimationColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -506,10 +506,10 @@ Partial Public Class DeptorsPropertyDS
             End Set
         End Property
         
-        Public Property PropPricePermanent() As Decimal
+        Public Property PropPricePermanent() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsProperty.PropPricePermanentColumn),Decimal)
+                    Return CType(Me(Me.tableDeptorsProperty.PropPricePermanentColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

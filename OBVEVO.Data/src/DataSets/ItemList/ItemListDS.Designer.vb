@@ -723,7 +723,7 @@ Partial Public Class ItemListDS
                     ByVal item_exclude As Boolean,  _
                     ByVal item_number As Integer,  _
                     ByVal item_sold As Boolean,  _
-                    ByVal item_sum As Decimal,  _
+                    ByVal item_sum As Double,  _
                     ByVal json As String,  _
                     ByVal made_year As Integer,  _
                     ByVal method_implementation As String,  _
@@ -731,11 +731,11 @@ Partial Public Class ItemListDS
                     ByVal owned_by_mortgagee As Boolean,  _
                     ByVal owned_by_price As Decimal,  _
                     ByVal owned_by_reason As String,  _
-                    ByVal price_balance As Decimal,  _
+                    ByVal price_balance As Double,  _
                     ByVal price_estimation As Double,  _
                     ByVal price_manager As Double,  _
-                    ByVal price_permanent As Decimal,  _
-                    ByVal price_sold As Decimal,  _
+                    ByVal price_permanent As Double,  _
+                    ByVal price_sold As Double,  _
                     ByVal quantity As Double,  _
                     ByVal reason_for_exclusion As String,  _
                     ByVal recepient_all As String,  _
@@ -896,7 +896,7 @@ Partial Public Class ItemListDS
             Me.Columns.Add(Me.columnitem_number)
             Me.columnitem_sold = New System.Data.DataColumn("item_sold", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnitem_sold)
-            Me.columnitem_sum = New System.Data.DataColumn("item_sum", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnitem_sum = New System.Data.DataColumn("item_sum", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnitem_sum)
             Me.columnjson = New System.Data.DataColumn("json", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnjson)
@@ -912,15 +912,15 @@ Partial Public Class ItemListDS
             Me.Columns.Add(Me.columnowned_by_price)
             Me.columnowned_by_reason = New System.Data.DataColumn("owned_by_reason", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnowned_by_reason)
-            Me.columnprice_balance = New System.Data.DataColumn("price_balance", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnprice_balance = New System.Data.DataColumn("price_balance", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnprice_balance)
             Me.columnprice_estimation = New System.Data.DataColumn("price_estimation", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnprice_estimation)
             Me.columnprice_manager = New System.Data.DataColumn("price_manager", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnprice_manager)
-            Me.columnprice_permanent = New System.Data.DataColumn("price_permanent", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnprice_permanent = New System.Data.DataColumn("price_permanent", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnprice_permanent)
-            Me.columnprice_sold = New System.Data.DataColumn("price_sold", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnprice_sold = New System.Data.DataColumn("price_sold", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnprice_sold)
             Me.columnquantity = New System.Data.DataColumn("quantity", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnquantity)
@@ -1416,10 +1416,10 @@ Partial Public Class ItemListDS
             End Set
         End Property
         
-        Public Property item_sum() As Decimal
+        Public Property item_sum() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableItemList.item_sumColumn),Decimal)
+                    Return CType(Me(Me.tableItemList.item_sumColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1520,10 +1520,10 @@ Partial Public Class ItemListDS
             End Set
         End Property
         
-        Public Property price_balance() As Decimal
+        Public Property price_balance() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableItemList.price_balanceColumn),Decimal)
+                    Return CType(Me(Me.tableItemList.price_balanceColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1559,10 +1559,10 @@ Partial Public Class ItemListDS
             End Set
         End Property
         
-        Public Property price_permanent() As Decimal
+        Public Property price_permanent() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableItemList.price_permanentColumn),Decimal)
+                    Return CType(Me(Me.tableItemList.price_permanentColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1572,10 +1572,10 @@ Partial Public Class ItemListDS
             End Set
         End Property
         
-        Public Property price_sold() As Decimal
+        Public Property price_sold() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableItemList.price_soldColumn),Decimal)
+                    Return CType(Me(Me.tableItemList.price_soldColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
