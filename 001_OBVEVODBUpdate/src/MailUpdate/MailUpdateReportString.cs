@@ -304,7 +304,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
             // in the caller. Numbers with no enum member fall to the default case.
             int typeReq = Int32.Parse(mail.type_request);
             DBCommon.RequestTypeEnum typeRequest = (DBCommon.RequestTypeEnum)typeReq;
-            switch (typeRequest)
+            switch ((OBVEVO.Domain.PacketRequest.RequestTypeEnum)typeRequest)
             {
                 case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Rospatent:
                     reportString = string.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты интеллектуальной деятельности в {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
