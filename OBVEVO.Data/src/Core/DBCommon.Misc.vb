@@ -156,6 +156,9 @@ Partial Module DBCommon
     Public Enum AssetsType
         Estate = 0
         Stock = 1
+        ''' <summary>A node that sums groups of both kinds (the estate's grand total).</summary>
+        Summary = 2
+        ASSETS = Summary
     End Enum
 
     Public Enum MovableItemType

@@ -325,6 +325,44 @@ Public Class PartCTests
     End Sub
 
     <Fact>
+    Public Sub TheEstateTotalsEachGroupWithTheGroupsBelowItApartForWhatItIncludesAndExcludes()
+        Dim buildings = DBCommon.GetGuid(DBCommon.SystemItemGroups.Buildings)
+        Dim groups As New ItemGroupDS()
+        Dim offices = ItemGroupBO.NewItemGroupRow(groups)
+        offices.name = "Офисы"
+        offices.manproc_id = _manProcId
+        offices.parent_group_id = buildings
+        groups.ItemGroup.AddItemGroupRow(offices)
+        ItemGroupBO.Create(groups)
+        For Each item In {(offices.group_id, 500.0, 700.0, False, False, False), (offices.group_id, 200.0, 0.0, True, False, False),
+                          (buildings, 100.0, 120.0, False, True, False), (buildings, 50.0, 60.0, False, False, True)}
+            Dim items As New ItemListDS()
+            Dim row = ItemListBO.NewItemListRow(items)
+            row.manproc_id = _manProcId
+            row.group_id = item.Item1
+            row.name = "Объект"
+            row.quantity = 1
+            row.price_balance = item.Item2
+            row.price_estimation = item.Item3
+            row.item_exclude = item.Item4
+            row.item_sold = item.Item5
+            If item.Item5 Then row.price_sold = 150
+            row.item_deposit = item.Item6
+            items.ItemList.AddItemListRow(row)
+            ItemListBO.Create(items)
+        Next
+        Dim list = ItemListBO.GetList(_manProcId)
+
+        Dim top = AssetsTotals.CalculateGroupKm(_manProcId, list, True).Cast(Of AssetsTotals)().Single(Function(t) t.grpId = buildings)
+        Assert.Equal({3, 1}, {top.ItogCountInc, top.ItogCountExc})
+        Assert.Equal({650.0, 200.0, 880.0, 150.0, 910.0}, {top.ItogBalancedInc, top.ItogBalancedExc, top.ItogEstimatedInc, top.ItogSoldInc, top.ItogoMarketPlaceInc})
+        Dim sub1 = top.SubGroup.Single()
+        Assert.Equal({"Офисы", "500", "200"}, {sub1.grpName, CStr(sub1.ItogBalancedInc), CStr(sub1.ItogBalancedExc)})
+        Assert.Equal(650.0, AssetsTotals.ExtrafloatingAssets(AssetsTotals.CalculateGroupKm(_manProcId, list)).ItogBalancedInc)
+        Assert.Equal(50.0, AssetsTotals.CreateDepositTotals(list).ItogBalancedInc)
+    End Sub
+
+    <Fact>
     Public Sub AnActionOfThePlanIsDatedByItsRuleAndItsTaskDoneMarksItDone()
         Dim procedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
         Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start) VALUES ('{0}', '{1}', '{2}', '{3}', '2024-01-10')",
