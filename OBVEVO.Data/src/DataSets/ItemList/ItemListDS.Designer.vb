@@ -745,7 +745,7 @@ Partial Public Class ItemListDS
                     ByVal registry_id As System.Guid,  _
                     ByVal report_string As String,  _
                     ByVal sold_contract_number As String,  _
-                    ByVal tag As Integer,  _
+                    ByVal tag As Short,  _
                     ByVal type6 As Integer,  _
                     ByVal valuta As String,  _
                     ByVal write_off_date As Date,  _
@@ -940,7 +940,7 @@ Partial Public Class ItemListDS
             Me.Columns.Add(Me.columnreport_string)
             Me.columnsold_contract_number = New System.Data.DataColumn("sold_contract_number", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsold_contract_number)
-            Me.columntag = New System.Data.DataColumn("tag", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.columntag = New System.Data.DataColumn("tag", GetType(Short), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntag)
             Me.columntype6 = New System.Data.DataColumn("type6", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntype6)
@@ -1702,10 +1702,10 @@ Partial Public Class ItemListDS
             End Set
         End Property
         
-        Public Property tag() As Integer
+        Public Property tag() As Short
             Get
                 Try 
-                    Return CType(Me(Me.tableItemList.tagColumn),Integer)
+                    Return CType(Me(Me.tableItemList.tagColumn),Short)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
