@@ -129,7 +129,7 @@ namespace OBVEVO.DataExchange
         /// Returns null for any id missing from docTypesMap, including the resolute types, which
         /// have no names.
         /// </summary>
-        public static String GetTypeNameById(int id)
+        public static String GetTypeNameById(this int id)
         {
             if (docTypesMap.ContainsKey((DataExchangeDocType)id))
             {

@@ -250,7 +250,7 @@ Partial Public Class CourtDocumentsDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddCourtDocumentsRow(ByVal file_path As String, ByVal id As System.Guid, ByVal manproc_id As System.Guid, ByVal type As Short) As CourtDocumentsRow
+        Public Overloads Function AddCourtDocumentsRow(ByVal file_path As String, ByVal id As System.Guid, ByVal manproc_id As System.Guid, ByVal type As Integer) As CourtDocumentsRow
             Dim rowCourtDocumentsRow As CourtDocumentsRow = CType(Me.NewRow,CourtDocumentsRow)
             rowCourtDocumentsRow.ItemArray = New Object() {file_path, id, manproc_id, type}
             Me.Rows.Add(rowCourtDocumentsRow)
@@ -280,7 +280,7 @@ Partial Public Class CourtDocumentsDS
             Me.Columns.Add(Me.columnid)
             Me.columnmanproc_id = New System.Data.DataColumn("manproc_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnmanproc_id)
-            Me.columntype = New System.Data.DataColumn("type", GetType(Short), Nothing, System.Data.MappingType.Element)
+            Me.columntype = New System.Data.DataColumn("type", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntype)
         End Sub
         
@@ -379,10 +379,10 @@ Partial Public Class CourtDocumentsDS
             End Set
         End Property
         
-        Public Property type() As Short
+        Public Property type() As Integer
             Get
                 Try 
-                    Return CType(Me(Me.tableCourtDocuments.typeColumn),Short)
+                    Return CType(Me(Me.tableCourtDocuments.typeColumn),Integer)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
