@@ -27,13 +27,13 @@ Namespace BO
 
         ''' <summary>Keeps a message loaded for the debtor (its id is given by the table).</summary>
         Public Shared Sub AddMessage(ByVal debtorId As Guid, ByVal message As FedresursMessageRecord)
-            Dim guid As Object = DBNull.Value
+            Dim messageGuid As Object = DBNull.Value
             Dim parsed As Guid
-            If Guid.TryParse(message.MessageGuid, parsed) Then guid = parsed
+            If Guid.TryParse(message.MessageGuid, parsed) Then messageGuid = parsed
             Call New BOQuery().Run("INSERT INTO ElrolorMessages (debtor_id, revision, body, publish_date, message_type, message_number, message_guid, arbitral_decree_type, decision_type) " &
                                    "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8)",
                                    debtorId, message.Revision, DBCommon.DBValue(message.Body), message.PublishDate, DBCommon.DBValue(message.MessageType), DBCommon.DBValue(message.MessageNumber),
-                                   guid, message.MessageArbitralDecreeType, DBCommon.DBValue(message.DecisionType))
+                                   messageGuid, message.MessageArbitralDecreeType, DBCommon.DBValue(message.DecisionType))
         End Sub
 
         Public Shared Sub DeleteMessage(ByVal messageId As Integer)

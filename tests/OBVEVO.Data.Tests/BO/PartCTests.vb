@@ -440,6 +440,26 @@ Public Class PartCTests
         Assert.Empty(MessageBO.GetAll(userId).Messages)
     End Sub
 
+    <Fact>
+    Public Sub AFailedTradeLoadedFromEfrsbGivesTheUserOneMessageAndOtherTradeResultsNone()
+        Dim debtorId = Guid.NewGuid()
+        Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES ('{0}', '{1}', '{2}', '{3}')",
+                              _manProcId, Guid.NewGuid(), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), debtorId))
+        Dim failed = Guid.NewGuid()
+        For Each message In {(failed, "Торги признаны несостоявшимися"), (Guid.NewGuid(), "Победитель торгов определён")}
+            ElrolorMessagesBO.AddMessage(debtorId, New OBVEVO.Domain.Efrsb.FedresursMessageRecord() With {
+                .MessageGuid = message.Item1.ToString(), .MessageType = "TradeResult", .Body = message.Item2, .PublishDate = New Date(2024, 3, 5), .MessageNumber = "1"})
+        Next
+        Assert.Equal(2, ElrolorMessagesBO.GetAllElrolorMessagesByDebtorId(debtorId).Count)
+        Dim userId = Guid.NewGuid()
+
+        For Each since In {New Date(2024, 3, 1), New Date(2024, 3, 2)}
+            MessageBO.CheckNewMessageInvalidDeal(ManagerProcedureBO.GetByManProcId(_manProcId), New DeptorDS(), userId, DB.g_Connection, since)
+        Next
+
+        Assert.Equal({failed}, MessageBO.GetAll(userId).Messages.Select(Function(m) m.object_id))
+    End Sub
+
     ''' <summary>A clock that stands at one moment.</summary>
     Private Class SimpleTimeProviderAt
         Implements ITimeProvider
