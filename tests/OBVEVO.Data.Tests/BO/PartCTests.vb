@@ -381,7 +381,7 @@ Public Class PartCTests
         Dim user As New GARTARO.Domain.User() With {.Id = Guid.NewGuid(), .Login = "manager"}
 
         AppointmentBO.CreateAppointmentsByManProc(procedure, ActionBO.GetByProcedureId(procedureType), user)
-        ActionStatusBO.InsertActionStatuses(Nothing, ActionBO.GetByProcedureId(procedureType), _manProcId)
+        ManagerProcedureBO.RecreateActionForAllProcedures()
 
         Dim task = AppointmentBO.DSToList(AppointmentBO.GetAppoinmentsByManProcID(_manProcId)).Single()
         Assert.Equal(New Date(2024, 1, 15), task.AppointmentDate)
