@@ -165,9 +165,9 @@ namespace App.Data {
             this.WriteCommand = this.CreateCommand2(StringTable.DRg());
         }
         
-        public global::CreditorRegistry.w FillByDocumentId(System.Guid document_id, string type) {
+        public global::OBVEVO.Data.ParamsDS FillByDocumentId(System.Guid document_id, string type) {
             try {
-                global::CreditorRegistry.w dataSet = new global::CreditorRegistry.w();
+                global::OBVEVO.Data.ParamsDS dataSet = new global::OBVEVO.Data.ParamsDS();
                 this.currentSelectCommand = this.CreateCommand2((StringTable.DRH() + type));
                 this.DataAdapter.SelectCommand = this.currentSelectCommand;
                 global::App.Data4.DbAdapterHelper.AddValueParameter(this.DataAdapter.SelectCommand, StringTable.vC(), global::App.Data4.RecordHelper.ToDbValue(document_id));

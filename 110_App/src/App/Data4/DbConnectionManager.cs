@@ -507,7 +507,7 @@ namespace App.Data4
 
                 // PostgreSQL error codes are mapped onto statuses; any other code is reported as
                 // Failed.
-                string errCode = ex.Code;
+                string errCode = (ex as PostgresException)?.SqlState;
                 if (Operators.CompareString(errCode, StringTable.PgCodeDatabaseMissing(), false) == 0)
                 {
                     return ConnectionStatus.MissingFile;
@@ -612,7 +612,7 @@ namespace App.Data4
             int.TryParse(port, out portNumber);
             connstr_builder.Port = portNumber;
             connstr_builder.Database = database;
-            connstr_builder.UserName = user;
+            connstr_builder.Username = user;
             connstr_builder.Password = password;
             // A CommandTimeout of 0 lets commands run with no time limit.
             connstr_builder.CommandTimeout = 0;
@@ -620,11 +620,9 @@ namespace App.Data4
             // reconnect paths depend on a fresh physical connection rather than a reused pooled
             // one.
             connstr_builder.Pooling = false;
-            connstr_builder.SSL = useSsl;
 
             // The enum is routed through IIf, which returns Object, so it is cast back via
-            // ToInteger; Require when SSL is on, Disable otherwise, matching the SSL flag set just
-            // above.
+            // ToInteger; Require when SSL is on, Disable otherwise (Npgsql 4 has no separate SSL flag).
             connstr_builder.SslMode = (Npgsql.SslMode)Conversions.ToInteger(Interaction.IIf(useSsl, Npgsql.SslMode.Require, Npgsql.SslMode.Disable));
 
             return connstr_builder.ConnectionString;

@@ -331,10 +331,10 @@ namespace App.Data4
 
         public static bool IsJointOwnershipInDb(Guid aID)
         {
-            RecordSet2 records = RecordQueries.LoadByIdInTransaction(aID, null, null);
-            if (records.Records.Count > 0 && records.Records[0].IsLinked)
+            OBVEVO.Data.ProcedureDS records = OBVEVO.Data.BO.ProcedureBO.GetById(aID, null, null);
+            if (records.Procedure.Count > 0 && records.Procedure[0].custom)
             {
-                Guid linkedId = records.Records[0].LinkedId;
+                Guid linkedId = records.Procedure[0].parent_id;
                 return linkedId == GetEnumGuid(OwnershipType2.Joint) || linkedId == GetEnumGuid(OwnershipType2.JointShare) || linkedId == GetEnumGuid(OwnershipType2.JointOther);
             }
             return aID == GetEnumGuid(OwnershipType2.Joint) || aID == GetEnumGuid(OwnershipType2.JointShare) || aID == GetEnumGuid(OwnershipType2.JointOther);
@@ -342,17 +342,17 @@ namespace App.Data4
 
         public static bool IsGuidOfType(Guid aID, OwnershipType2 aType)
         {
-            RecordSet2 records = RecordQueries.LoadByIdInTransaction(aID, null, null);
-            if (records.Records[0].IsLinked)
-                return records.Records[0].LinkedId == GetEnumGuid(aType);
+            OBVEVO.Data.ProcedureDS records = OBVEVO.Data.BO.ProcedureBO.GetById(aID, null, null);
+            if (records.Procedure[0].custom)
+                return records.Procedure[0].parent_id == GetEnumGuid(aType);
             return aID == GetEnumGuid(aType);
         }
 
         public static Guid ResolveLinkedGuid(Guid aID)
         {
-            RecordSet2 records = RecordQueries.LoadByIdInTransaction(aID, null, null);
-            if (records.Records[0].IsLinked)
-                return records.Records[0].LinkedId;
+            OBVEVO.Data.ProcedureDS records = OBVEVO.Data.BO.ProcedureBO.GetById(aID, null, null);
+            if (records.Procedure[0].custom)
+                return records.Procedure[0].parent_id;
             return aID;
         }
 
@@ -363,9 +363,9 @@ namespace App.Data4
             if ((int)found != 0)
                 return found;
 
-            RecordSet2 records = RecordQueries.LoadByIdInTransaction(aID, aTransaction, null);
-            if (records.Records.Count > 0 && records.Records[0].IsLinked && !records.Records[0].IsLinkedIdNull())
-                return FindAssetType(records.Records[0].LinkedId, aTransaction);
+            OBVEVO.Data.ProcedureDS records = OBVEVO.Data.BO.ProcedureBO.GetById(aID, aTransaction, null);
+            if (records.Procedure.Count > 0 && records.Procedure[0].custom && !records.Procedure[0].Isparent_idNull())
+                return FindAssetType(records.Procedure[0].parent_id, aTransaction);
             return (OwnershipType2)0;
         }
 
@@ -441,14 +441,14 @@ namespace App.Data4
 
         public static bool IsLinkedRecord(Guid aID)
         {
-            return RecordQueries.LoadByIdInTransaction(aID, null, null).Records[0].IsLinked;
+            return OBVEVO.Data.BO.ProcedureBO.GetById(aID, null, null).Procedure[0].custom;
         }
 
         public static Guid ResolveSourceGuid(Guid aID)
         {
-            RecordSet2 records = RecordQueries.LoadByIdInTransaction(aID, null, null);
-            if (records.Records[0].IsLinked)
-                return records.Records[0].LinkedId;
+            OBVEVO.Data.ProcedureDS records = OBVEVO.Data.BO.ProcedureBO.GetById(aID, null, null);
+            if (records.Procedure[0].custom)
+                return records.Procedure[0].parent_id;
             return aID;
         }
 
@@ -642,33 +642,34 @@ namespace App.Data4
         private static IList LoadUserBulletins(Guid aParentId)
         {
             ArrayList bulletins = new ArrayList();
-            DocumentSet documents = RecordLoader.LoadMatchingGuid(aParentId);
-            foreach (DocumentSet.DocumentRow row in documents.Documents)
+            OBVEVO.Data.DocumentDS documents = new OBVEVO.Data.DocumentDS();
+            new OBVEVO.Data.DocumentDSTableAdapters.DocumentTableAdapter().FillWhere2(documents.Document, "D.document_id IN (SELECT document_id FROM DocumentGroupValues WHERE documentgroup_id = @p0)", aParentId);
+            foreach (OBVEVO.Data.DocumentDS.DocumentRow row in documents.Document)
             {
                 bool exists = false;
                 foreach (Bulletin bulletin in bulletins)
                 {
-                    if (bulletin.DocumentId == row.Id)
+                    if (bulletin.DocumentId == row.document_id)
                     {
                         exists = true;
                         break;
                     }
                 }
                 if (!exists)
-                    bulletins.Add(new Bulletin(BulletinTypes.BulletinUser, row.Id, row.Name));
+                    bulletins.Add(new Bulletin(BulletinTypes.BulletinUser, row.document_id, row.name));
             }
             return bulletins;
         }
 
-        public static ArrayList FilterBulletinItems(BulletinRepository.BulletinDraft[] aItems, Guid aDocumentId)
+        public static ArrayList FilterBulletinItems(OBVEVO.Data.BO.AssemblyBO.AgendaItem[] aItems, Guid aDocumentId)
         {
             ArrayList result = new ArrayList();
             BulletinTypes type = FindBulletinType(GetAllBulletins(), aDocumentId);
-            foreach (BulletinRepository.BulletinDraft item in aItems)
+            foreach (OBVEVO.Data.BO.AssemblyBO.AgendaItem item in aItems)
             {
-                if (item.BulletinType() == BulletinTypes.BulletinUser && item.ReferenceId() == aDocumentId)
+                if (item.BulletinType == BulletinTypes.BulletinUser && item.IdBulletinUser == aDocumentId)
                     result.Add(item);
-                if (item.BulletinType() != BulletinTypes.BulletinUser && item.BulletinType() == type)
+                if (item.BulletinType != BulletinTypes.BulletinUser && item.BulletinType == type)
                     result.Add(item);
             }
             return result;
