@@ -204,7 +204,7 @@ namespace App.Exposure
             Родители = ПолучитьРодителей();
             // The encumbrance map must also be loaded before the objects are built, because
             // ЗаполнитьОписаниеСредствами reads it for every row.
-            ОбременияПредметовТоргов = RecordRepository2.LoadNameMap(ManProcId);
+            ОбременияПредметовТоргов = OBVEVO.Data.BO.ItemListBO.GetItemsClaimList(ManProcId);
 
             ОбъектыКМДляЭкспозиции = ПолучитьОбъектыКМ();
 
@@ -215,7 +215,7 @@ namespace App.Exposure
                 o.ID_Object = objId;
                 // The digest is taken from the fully built object, so any later change to its
                 // fields is not reflected here.
-                o.md5 = obj.ComputeDigest();
+                o.md5 = obj.md5();
 
                 //Получить путь к файлам 
                 string objPath = Path.Combine(PhotosThumbnailsFolder, objId);
@@ -298,21 +298,21 @@ namespace App.Exposure
         private Dictionary<Guid, Guid> ПолучитьРодителей()
         {
             var parents = new Dictionary<Guid, Guid>();
-            ItemGroup result = BalanceRepository.LoadById(ManProcId, null);
-            if (result.A.Rows.Count > 0)
+            ItemGroupDS result = OBVEVO.Data.BO.ItemGroupBO.GetList(ManProcId);
+            if (result.ItemGroup.Rows.Count > 0)
             {
-                foreach (ItemGroup.AssetCategoryRow row in result.A)
+                foreach (ItemGroupDS.ItemGroupRow row in result.ItemGroup)
                 {
-                    // A category that meets this condition maps to the parent in row.e. Every
+                    // A category that meets this condition maps to its parent group. Every
                     // other category maps to itself, so a lookup always yields a group-level key.
-                    // A duplicate row.A would make Add throw.
-                    if (row.b && !row.O())
+                    // A duplicate group id would make Add throw.
+                    if (row.iscustom && !row.Isparent_group_idNull())
                     {
-                        parents.Add(row.A, row.e);
+                        parents.Add(row.group_id, row.parent_group_id);
                     }
                     else
                     {
-                        parents.Add(row.A, row.A);
+                        parents.Add(row.group_id, row.group_id);
                     }
                 }
             }
@@ -321,8 +321,8 @@ namespace App.Exposure
 
         private List<ОбъектКМ_для_экспозиции> ПолучитьОбъектыКМ()
         {
-            ItemsForBiddingDS cList = RecordRepository2.LoadMappedSet(ManProcId);
-            ItemsForBiddingDS buList = OrderDataAccess.FetchMappedById(ManProcId);
+            ItemsForBiddingDS cList = OBVEVO.Data.BO.ItemListBO.GetDatamartItemsForBidding(ManProcId);
+            ItemsForBiddingDS buList = OBVEVO.Data.BO.DeptorDebtsBO.GetDatamartItemsForBidding(ManProcId);
 
             IEnumerable<ItemsForBiddingDS.ItemsForBiddingRow> allBiddings = null;
             // The two sources are merged and ordered by ItemKey, so "Без наименования" numbering
@@ -870,7 +870,7 @@ namespace App.Exposure
             {
                 try
                 {
-                    RecordRepository2.SetFlagForMany(ИмущесствоГуиды, ПринятВитрину);
+                    OBVEVO.Data.BO.ItemListBO.UpdateAtDMForBiddingByItemId(ИмущесствоГуиды, ПринятВитрину);
                 }
                 catch (Exception e)
                 {
@@ -912,7 +912,7 @@ namespace App.Exposure
             {
                 try
                 {
-                    OrderDataAccess.SetFlagForIds(ЛотГуиды, ПринятВитрину);
+                    OBVEVO.Data.BO.DeptorDebtsBO.UpdateAtDMForBiddingByItemId(ЛотГуиды, ПринятВитрину);
                 }
                 catch (Exception e)
                 {
@@ -940,7 +940,7 @@ namespace App.Exposure
         /// <returns></returns>
         private Dictionary<Guid, bool> ВзятьУчастияИЛоты()
         {
-            return OrderDataAccess.GetFlagsById(ManProcId);
+            return OBVEVO.Data.BO.DeptorDebtsBO.GetDMItemsForBiddingIdsAndStatus(ManProcId);
         }
 
         private bool ВзятьУчастияЛоты(Guid ИмуществоГуид)
