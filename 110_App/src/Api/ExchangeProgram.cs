@@ -54,9 +54,10 @@ namespace Api
         /// </summary>
         private static readonly string localPath = Path.GetDirectoryName(typeof(ExchangeProgram).GetType().Assembly.Location);
         /// <summary>
-        ///  Файл журнала.
+        ///  Файл журнала. Read on use, so a name the string table cannot give fails inside Main's
+        ///  error handling instead of in the type initializer.
         /// </summary>
-        private static readonly string logDirectory = Path.Combine(localApplicationData, StringTable.q());
+        private static string logDirectory => Path.Combine(localApplicationData, StringTable.q());
         /// <summary>
         ///  Менеджер обмена.
         /// </summary>
@@ -157,7 +158,15 @@ namespace Api
         {
             // The format and time pattern come from the string table; the message is the third
             // argument.
-            Console.Error.WriteLine(StringTable.C(), DateTime.Now.ToString(StringTable.c()), msg);
+            try
+            {
+                Console.Error.WriteLine(StringTable.C(), DateTime.Now.ToString(StringTable.c()), msg);
+            }
+            catch (NotSupportedException)
+            {
+                // The format is a hidden string: the message is written without it.
+                Console.Error.WriteLine(msg);
+            }
         }
 
         /// <summary>
