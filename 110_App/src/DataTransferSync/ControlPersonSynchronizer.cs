@@ -41,7 +41,7 @@ namespace DataTransferSync
             {
                 var MimelioClient = new ControlPersonTaskClient(certificateThumbprint);
                 var lastCallTime = new ControlPersonTaskPoller();
-                var ControlPersonDA = new ControlRecordService(DbConnectionManager.Connection);
+                var ControlPersonDA = new GARTARO.Subsidiary.Data.BO.MimelioControlPersonBO(DbConnectionManager.Connection);
                 var ToRepeat = new List<DataTransferProcedureInfo>();
 
                 // The first pass fills ToRepeat with procedures whose task is known or newly
@@ -91,7 +91,7 @@ namespace DataTransferSync
         /// <param name="mimelioClient">Клиент Пробили.</param>
         /// <param name="infos">Обрабатываемые процедура СМЭВ передача данных.</param>
         /// <param name="ReadyForMimelio">Процедуры успешно переданных запросов в Пробили</param>
-        private bool TransferLogic(ControlPersonTaskClient mimelioClient, ControlRecordService ControlPersonDA, IList<DataTransferProcedureInfo> infos, IList<DataTransferProcedureInfo> ReadyForMimelio)
+        private bool TransferLogic(ControlPersonTaskClient mimelioClient, GARTARO.Subsidiary.Data.BO.MimelioControlPersonBO ControlPersonDA, IList<DataTransferProcedureInfo> infos, IList<DataTransferProcedureInfo> ReadyForMimelio)
         {
             bool result = true;
 
@@ -125,30 +125,30 @@ namespace DataTransferSync
                     }
 
                     // Получаем данные состояния запроса в Mimelio
-                    var MimelioRequestStatus = ControlPersonDA.GetHeader(manProcId);
+                    var MimelioRequestStatus = ControlPersonDA.GetMimelioControlPersonSavedTaskData(manProcId);
 
                     // A stored InvoiceNumber means a task id was saved earlier. A header with only
                     // IssuedOn set means the last attempt failed and only its time was recorded.
-                    bool MimelioRequestWasSent = MimelioRequestStatus != null && MimelioRequestStatus.InvoiceNumber.HasValue;
+                    bool MimelioRequestWasSent = MimelioRequestStatus != null && MimelioRequestStatus.TaskId.HasValue;
                     bool DebtorChangedSinceRequest = false;
                     bool RequestWasSentRecently = false;
 
                     if (MimelioRequestStatus != null)
                     {
                         // Проверяем изменялись ли реквизиты организации после запроса
-                        var Inn = MimelioRequestStatus.Reference;
+                        var Inn = MimelioRequestStatus.InnOgrnHash;
                         // The stored Reference is compared against the current INN and OGRN. A
                         // mismatch means the debtor's details changed, so the old task no longer
                         // applies and a new request is sent.
-                        DebtorChangedSinceRequest = !ControlPersonDA.MatchesHash(Inn, debtorInn, debtorOgrn);
+                        DebtorChangedSinceRequest = !ControlPersonDA.IsCurrentDebtorDataActual(Inn, debtorInn, debtorOgrn);
 
                         // A 24-hour back-off applies only to failed attempts, which have a date
                         // but no task id, and only while the debtor's details are unchanged. For
                         // example, a failure 5 hours ago blocks a resend, while one 30 hours ago
                         // allows it.
-                        if (MimelioRequestStatus.IssuedOn.HasValue && !DebtorChangedSinceRequest && MimelioRequestStatus.InvoiceNumber == null)
+                        if (MimelioRequestStatus.LoadDate.HasValue && !DebtorChangedSinceRequest && MimelioRequestStatus.TaskId == null)
                         {
-                            var RequestSentTime = MimelioRequestStatus.IssuedOn.Value;
+                            var RequestSentTime = MimelioRequestStatus.LoadDate.Value;
                             var timePassedSinceRequest = (DateTime.Now - RequestSentTime).TotalHours;
                             RequestWasSentRecently = timePassedSinceRequest < 24;
                         }
@@ -160,7 +160,7 @@ namespace DataTransferSync
                         // A task id with no IssuedOn date means the persons were not yet loaded,
                         // so the procedure is polled again. Once they are loaded,
                         // WriteRecordWithDate sets the date and later runs skip polling.
-                        if (!MimelioRequestStatus.IssuedOn.HasValue)
+                        if (!MimelioRequestStatus.LoadDate.HasValue)
                         {
                             ReadyForMimelio.Add(info);
                         }
@@ -175,26 +175,26 @@ namespace DataTransferSync
 
                         // отправка запроса в Пробили
                         TaskData = GetTaskData_WithLogMessages(mimelioClient, debtorInn, debtorOgrn);
-                        // Only a New status gives a task id worth storing and polling. Any other
+                        // Only a Create status gives a task id worth storing and polling. Any other
                         // status stores just the attempt time, which starts the 24-hour back-off.
-                        if (TaskData.StatusId == ControlPersonTaskStatuses.New)
+                        if (TaskData.StatusId == ControlPersonTaskStatuses.Create)
                         {
                             // создание задания на получение контрольных лиц
-                            ControlPersonDA.WriteRecord(manProcId, TaskData.Id.Value, debtorInn, debtorOgrn);
+                            ControlPersonDA.SaveMimelioControlPersonSavedTaskData(manProcId, TaskData.Id.Value, debtorInn, debtorOgrn);
                             AddLogMessage(StringTable.RequestSent());
                             ReadyForMimelio.Add(info);
                         }
                         else if (TaskData.StatusId == ControlPersonTaskStatuses.Error && mimelioClient.IsPermanentError(TaskData))
                         {
                             // если ошибка в запросе, то сохраним время запроса
-                            ControlPersonDA.WriteDatedRecord(manProcId, debtorInn, debtorOgrn, DateTime.Now);
+                            ControlPersonDA.SaveMimelioControlPersonLoadDateIfFail(manProcId, debtorInn, debtorOgrn, DateTime.Now);
                             AddLogMessage(StringTable.RequestRetryNotice());
                             result = false;
                         }
                         else
                         {
                             // сохранение времени НЕуспешного запроса
-                            ControlPersonDA.WriteDatedRecord(manProcId, debtorInn, debtorOgrn, DateTime.Now);
+                            ControlPersonDA.SaveMimelioControlPersonLoadDateIfFail(manProcId, debtorInn, debtorOgrn, DateTime.Now);
                             AddErrorMessage(StringTable.RequestSendError(), debtorName);
                             AddErrorMessage(StringTable.RequestErrorDetails(), TaskData.Error);
                             result = false;
@@ -268,7 +268,7 @@ namespace DataTransferSync
         /// <summary>
         /// Проверка статуса заданий процедур
         /// </summary>
-        private bool TransferLogic(ControlPersonTaskClient mimelioClient, ControlRecordService ControlPersonDA, List<DataTransferProcedureInfo> infos)
+        private bool TransferLogic(ControlPersonTaskClient mimelioClient, GARTARO.Subsidiary.Data.BO.MimelioControlPersonBO ControlPersonDA, List<DataTransferProcedureInfo> infos)
         {
             bool result = true;
 
@@ -324,7 +324,7 @@ namespace DataTransferSync
         /// procedure is added to toRemove. Still-running statuses count as success and stay queued
         /// for the next round.
         /// </summary>
-        private bool TransferLogic(ControlPersonTaskClient mimelioClient, ControlRecordService ControlPersonDA, DataTransferProcedureInfo info, List<DataTransferProcedureInfo> toRemove)
+        private bool TransferLogic(ControlPersonTaskClient mimelioClient, GARTARO.Subsidiary.Data.BO.MimelioControlPersonBO ControlPersonDA, DataTransferProcedureInfo info, List<DataTransferProcedureInfo> toRemove)
         {
             bool result;
             string debtorName;
@@ -335,13 +335,13 @@ namespace DataTransferSync
                 var ManProcID = info.ManProcID;
 
                 // идентификатор задачи, сохраненный при отправке запроса
-                var MimelioRequestStatus = ControlPersonDA.GetHeader(ManProcID);
+                var MimelioRequestStatus = ControlPersonDA.GetMimelioControlPersonSavedTaskData(ManProcID);
                 uint taskDataId;
                 NTaskData taskData;
                 IList<NContactInfoV2> controlPersonList;
 
                 // извлекаем данные из пакета по идентификатору
-                taskData = GetTaskData_WithLogMessages(mimelioClient, MimelioRequestStatus.InvoiceNumber.Value, debtorName);
+                taskData = GetTaskData_WithLogMessages(mimelioClient, MimelioRequestStatus.TaskId.Value, debtorName);
 
                 switch (taskData.StatusId)
                 {
@@ -360,14 +360,14 @@ namespace DataTransferSync
                             // The date is written only after the persons are saved. From then on
                             // the first pass treats this request as finished and does not poll it
                             // again.
-                            ControlPersonDA.WriteRecordWithDate(ManProcID, taskDataId, INN, OGRN, DateTime.Now);
+                            ControlPersonDA.SaveMimelioControlPersonSavedTaskData(ManProcID, taskDataId, INN, OGRN, DateTime.Now);
                             toRemove.Add(info);
                         }
                         result = true;
                         break;
                     case ControlPersonTaskStatuses.Delete:
                         // удаляем идентификатор, чтобы создать новый запрос
-                        ControlPersonDA.DeleteRecord(ManProcID);
+                        ControlPersonDA.DeleteMimelioSavedTaskData(ManProcID);
 
                         // также исключаем из цикла
                         toRemove.Add(info);
