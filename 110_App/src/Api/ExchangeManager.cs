@@ -1445,9 +1445,9 @@ namespace Api
 			Log.DebugFormat(StringTable.LocalText446(), tempFolder);
 			Log.DebugFormat(StringTable.LocalText447(), sourcePath);
 			int num = 0;
-			using (SyncFileReader reader = new SyncFileReader(sourcePath, StringTable.LocalText448(), true))
+			using (FindFiles.FileSystemEnumerator reader = new FindFiles.FileSystemEnumerator(sourcePath, StringTable.LocalText448(), true))
 			{
-				foreach (object[] item in reader.ReadEntries())
+				foreach (object[] item in reader.Matches())
 				{
 					string text = string.Empty;
 					try
