@@ -2065,7 +2065,7 @@ namespace Api
 					DebtorsDataSet debts = analyticsService.LoadByGuid(item.ManProcID);
 					Log.DebugFormat(StringTable.LocalText502(), item.ManProcID);
 					Log.DebugFormat(StringTable.LocalText503(), Enumerable.Count(debts.Debtors));
-					if (debts.Debtors.Count > 0)
+					if (debts.Debtors.Rows.Count > 0)
 					{
 						Interop.Mimelio.DebtorAnalytics.Model.DebitorAnalyticsRequest request = this.BuildAnalyticsRequest(debts, item.DebtorInfo);
 						if (request != null)
