@@ -22,7 +22,7 @@ namespace Efrsb.Messages
     /// <summary>
     /// Методы EVRONO.
     /// </summary>
-    public class EvronoMailMethod : Tested_over_ama
+    public class EvronoMailMethod : Tested_over_gartaro
     {
         protected Form Owner;
 
@@ -495,11 +495,11 @@ namespace Efrsb.Messages
             // Unknown modes are only logged, and nothing is queued.
             if (mode == StringTable.StatisticsModePrimary())
             {
-                ControlPersonCache.Instance().QueueSave(p_publication_time, p_FileName, p_FilePath, DocumentCode.StatisticsPrimary);
+                Interop.Datamart.DMStatisticSender.Instance.SendStatistic(p_publication_time, p_FileName, p_FilePath, Interop.Datamart.DMStatisticSections.SignAndSendEVRONO);
             }
             else if (mode == StringTable.StatisticsModeSecondary())
             {
-                ControlPersonCache.Instance().QueueSave(p_publication_time, p_FileName, p_FilePath, DocumentCode.StatisticsSecondary);
+                Interop.Datamart.DMStatisticSender.Instance.SendStatistic(p_publication_time, p_FileName, p_FilePath, Interop.Datamart.DMStatisticSections.SignByDigitalSignatureManagerFromEVRONO);
             }
             else
             {
@@ -514,7 +514,7 @@ namespace Efrsb.Messages
         {
             // The secondary folders of the procedure are created if needed before the subfolder
             // name is added.
-            return Path.Combine(DocumentPaths.EnsureSecondaryFolders(host_procedure_id, null), Postfix);
+            return Path.Combine(OBVEVO.Data.BO.FileStorageBO.CreateCorespondenceFolder(host_procedure_id, null), Postfix);
         }
 
         /// <summary>
