@@ -1445,9 +1445,9 @@ namespace Api
 			Log.DebugFormat(StringTable.LocalText446(), tempFolder);
 			Log.DebugFormat(StringTable.LocalText447(), sourcePath);
 			int num = 0;
-			using (SyncFileReader reader = new SyncFileReader(sourcePath, StringTable.LocalText448(), true))
+			using (FindFiles.FileSystemEnumerator reader = new FindFiles.FileSystemEnumerator(sourcePath, StringTable.LocalText448(), true))
 			{
-				foreach (object[] item in reader.ReadEntries())
+				foreach (object[] item in reader.Matches())
 				{
 					string text = string.Empty;
 					try
@@ -2065,7 +2065,7 @@ namespace Api
 					DebtorsDataSet debts = analyticsService.LoadByGuid(item.ManProcID);
 					Log.DebugFormat(StringTable.LocalText502(), item.ManProcID);
 					Log.DebugFormat(StringTable.LocalText503(), Enumerable.Count(debts.Debtors));
-					if (debts.Debtors.Count > 0)
+					if (debts.Debtors.Rows.Count > 0)
 					{
 						Interop.Mimelio.DebtorAnalytics.Model.DebitorAnalyticsRequest request = this.BuildAnalyticsRequest(debts, item.DebtorInfo);
 						if (request != null)
