@@ -168,10 +168,10 @@ namespace ClaimInclusionEstimates
                 return null;
 
             ManagerProcedureType type = DBCommon.GetProcedureType(procId, null);
-            ArbitralDecreeType finishArbitralDecreeType = ArbitralDecreeType.Result;
+            ArbitralDecreeType finishArbitralDecreeType = ArbitralDecreeType.ArbitralDecree8;
             // A finish is accepted either as a result decree or, depending on the procedure type,
             // as liquidation for a property complex or as manager removal for every other type.
-            ArbitralDecreeType arbitralDecreeType = type == ManagerProcedureType.DebtRestructuring ? ArbitralDecreeType.DebtorWasLiquidated : ArbitralDecreeType.ManagerWasRemoved;
+            ArbitralDecreeType arbitralDecreeType = type == ManagerProcedureType.DebtRestructuring ? ArbitralDecreeType.ArbitralDecree21 : ArbitralDecreeType.ArbitralDecree25;
             // Like the start lookup, this takes the first match and does not check for duplicates.
             return efrsbDemandInfos.Where(info => info.EfrsbDemand.ManagerProcedureId == manProcId && (info.ElrolorMessages.EfrsbArbitralDecreeType == finishArbitralDecreeType || info.ElrolorMessages.EfrsbArbitralDecreeType == arbitralDecreeType)).FirstOrDefault();
         }
@@ -269,24 +269,24 @@ namespace ClaimInclusionEstimates
             {
                 case ManagerProcedureType.ObservationNew:
                 case ManagerProcedureType.Observation:
-                    return ArbitralDecreeType.IntroductionOfConservation;
+                    return ArbitralDecreeType.ArbitralDecree11;
 
                 case ManagerProcedureType.CompetitiveProceedingsNew:
                 case ManagerProcedureType.CompetitiveProceedings:
                 case ManagerProcedureType.AbsentDebtorNew:
                 case ManagerProcedureType.AbsentDebtor:
-                    return ArbitralDecreeType.IntroductionOfRestructuringProceedings;
+                    return ArbitralDecreeType.ArbitralDecree7;
 
                 case ManagerProcedureType.ExternalManagementNew:
                 case ManagerProcedureType.ExternalManagement:
-                    return ArbitralDecreeType.IntroductionOfBankruptcyProceedings;
+                    return ArbitralDecreeType.ArbitralDecree1;
 
                 case ManagerProcedureType.DebtRestructuring:
-                    return ArbitralDecreeType.Introduction;
+                    return ArbitralDecreeType.ArbitralDecree18;
 
                 case ManagerProcedureType.PropertyRealization:
                 case ManagerProcedureType.DeceasedDebtor:
-                    return ArbitralDecreeType.ConsiderationManagerReplacement;
+                    return ArbitralDecreeType.ArbitralDecree19;
 
                 default:
                     // An out-of-range value makes the filter in GetMessageRecord match no stored
@@ -386,24 +386,24 @@ namespace ClaimInclusionEstimates
             // duplicate message.
             switch (messageType)
             {
-                case MessageType.MessageAboutMeetingWithCreditors:
+                case MessageType.Meeting:
                     return "Сообщение о собрании кредиторов";
-                case MessageType.MessageAboutResultsOfMeetingWithCreditors:
+                case MessageType.MeetingResult:
                     return "Собрание о результатах проведения собрания кредиторов";
 
-                case MessageType.NotificationOfACommitteeOfCreditors:
+                case MessageType.Committee:
                     return "Уведомление о проведении комитета кредиторов";
-                case MessageType.MessageAboutTheMeetingOfCreditorsCommittee:
+                case MessageType.CommitteeResult:
                     return "Сообщение о результатах проведения комитета кредиторов";
 
-                case MessageType.NotificationOfTheMeetingOfEmployees:
+                case MessageType.MeetingWorker:
                     return "Уведомление о проведении собрания работников";
-                case MessageType.MessageAboutDecisionsTakenByMeetingOfEmployees:
+                case MessageType.MeetingWorkerResult:
                     return "Сведения о решениях, принятых собранием работников";
 
-                case MessageType.NotificationOfTheMeetingOfConstructionParticipants:
+                case MessageType.MeetingParticipantsBuilding:
                     return "Уведомление о проведении собрания участников строительства";
-                case MessageType.PublishAResultsOfTheMeetingOfConstructionParticipants:
+                case MessageType.MeetingPartBuildResult:
                     return "Сообщение о результатах проведения собрания участников строительства";
 
                 default:
@@ -420,14 +420,14 @@ namespace ClaimInclusionEstimates
             // adding to both.
             switch (messageType)
             {
-                case MessageType.MessageAboutMeetingWithCreditors:
-                case MessageType.MessageAboutResultsOfMeetingWithCreditors:
-                case MessageType.NotificationOfTheMeetingOfEmployees:
-                case MessageType.MessageAboutDecisionsTakenByMeetingOfEmployees:
-                case MessageType.NotificationOfACommitteeOfCreditors:
-                case MessageType.MessageAboutTheMeetingOfCreditorsCommittee:
-                case MessageType.NotificationOfTheMeetingOfConstructionParticipants:
-                case MessageType.PublishAResultsOfTheMeetingOfConstructionParticipants:
+                case MessageType.Meeting:
+                case MessageType.MeetingResult:
+                case MessageType.MeetingWorker:
+                case MessageType.MeetingWorkerResult:
+                case MessageType.Committee:
+                case MessageType.CommitteeResult:
+                case MessageType.MeetingParticipantsBuilding:
+                case MessageType.MeetingPartBuildResult:
                     return true;
                 default:
                     return false;
@@ -443,10 +443,10 @@ namespace ClaimInclusionEstimates
             // the default.
             switch (messageType)
             {
-                case MessageType.MessageAboutResultsOfMeetingWithCreditors:
-                case MessageType.MessageAboutTheMeetingOfCreditorsCommittee:
-                case MessageType.MessageAboutDecisionsTakenByMeetingOfEmployees:
-                case MessageType.PublishAResultsOfTheMeetingOfConstructionParticipants:
+                case MessageType.MeetingResult:
+                case MessageType.CommitteeResult:
+                case MessageType.MeetingWorkerResult:
+                case MessageType.MeetingPartBuildResult:
                     return true;
                 default:
                     return false;

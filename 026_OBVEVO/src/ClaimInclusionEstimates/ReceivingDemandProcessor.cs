@@ -7,7 +7,6 @@ using OBVEVO.DataExchange;
 using log4net;
 using GARTARO.DBHelpers;
 using GARTARO.AutomationEFRSB.Controllers;
-using GARTARO.AutomationEFRSB.Patterns;
 using GARTARO.AutomationEFRSB.Models.MessageData.Participants;
 using GARTARO.AutomationEFRSB.Models.MessageData.Demands;
 using GARTARO.AutomationEFRSB.Models.MessageData;

@@ -178,17 +178,17 @@ namespace ClaimReceiptEstimates
         {
             Dictionary<int, CreditorsDemandRegistered_Queues> map = new Dictionary<int, CreditorsDemandRegistered_Queues>();
             // Очереди с включёнными требованиями (Иск + Об_Завед)
-            map.Add(1, CreditorsDemandRegistered_Queues.Accepted); // Входящий иск
+            map.Add(1, CreditorsDemandRegistered_Queues.FirstQueue); // Входящий иск
             // Several registry queues share one notice code. Queues 41–44 all map to Part.
-            map.Add(2, CreditorsDemandRegistered_Queues.Inventory); // Об_Зарегистрировано
-            map.Add(3, CreditorsDemandRegistered_Queues.Refused); // ОтказВход
+            map.Add(2, CreditorsDemandRegistered_Queues.SecondQueue); // Об_Зарегистрировано
+            map.Add(3, CreditorsDemandRegistered_Queues.ThirdQueue); // ОтказВход
             // Очереди с частично включёнными требованиями (Иск + Об_Завед)
-            map.Add(41, CreditorsDemandRegistered_Queues.Part); // РТК
-            map.Add(42, CreditorsDemandRegistered_Queues.Part); // РТКПовТр
-            map.Add(43, CreditorsDemandRegistered_Queues.Part); // РТКТреб
-            map.Add(44, CreditorsDemandRegistered_Queues.Part); // РТКПовТрТреб
+            map.Add(41, CreditorsDemandRegistered_Queues.OutOfQueues); // РТК
+            map.Add(42, CreditorsDemandRegistered_Queues.OutOfQueues); // РТКПовТр
+            map.Add(43, CreditorsDemandRegistered_Queues.OutOfQueues); // РТКТреб
+            map.Add(44, CreditorsDemandRegistered_Queues.OutOfQueues); // РТКПовТрТреб
             // Очередь с отклонёнными требованиями
-            map.Add(DemandMessageLinker.QueueDeferredRefusal, CreditorsDemandRegistered_Queues.Denial); // ОтлОтказ
+            map.Add(DemandMessageLinker.QueueDeferredRefusal, CreditorsDemandRegistered_Queues.Other); // ОтлОтказ
             
             return map;
         }
@@ -201,19 +201,19 @@ namespace ClaimReceiptEstimates
         {
             Dictionary<int, CreditorsDemandRegistered_Queues> map = new Dictionary<int, CreditorsDemandRegistered_Queues>();
             // Очереди с включёнными требованиями (Иск + Об_Завед)
-            map.Add(1, CreditorsDemandRegistered_Queues.Accepted); // Входящий иск
-            map.Add(2, CreditorsDemandRegistered_Queues.Inventory); // Об_Зарегистрировано
+            map.Add(1, CreditorsDemandRegistered_Queues.FirstQueue); // Входящий иск
+            map.Add(2, CreditorsDemandRegistered_Queues.SecondQueue); // Об_Зарегистрировано
             // The builder map additionally maps queue 10 and gives queue 3 a different code than
             // the regular map.
-            map.Add(10, CreditorsDemandRegistered_Queues.Refused); // Отказ
-            map.Add(3, CreditorsDemandRegistered_Queues.PartAndDenial); // ОтказВход
+            map.Add(10, CreditorsDemandRegistered_Queues.ThirdQueue); // Отказ
+            map.Add(3, CreditorsDemandRegistered_Queues.FourthQueue); // ОтказВход
             // Очереди с частично включёнными требованиями (Иск + Об_Завед)
-            map.Add(41, CreditorsDemandRegistered_Queues.Part); // РТК
-            map.Add(42, CreditorsDemandRegistered_Queues.Part); // РТКПовТр
-            map.Add(43, CreditorsDemandRegistered_Queues.Part); // РТКТреб
-            map.Add(44, CreditorsDemandRegistered_Queues.Part); // РТКПовТрТреб
+            map.Add(41, CreditorsDemandRegistered_Queues.OutOfQueues); // РТК
+            map.Add(42, CreditorsDemandRegistered_Queues.OutOfQueues); // РТКПовТр
+            map.Add(43, CreditorsDemandRegistered_Queues.OutOfQueues); // РТКТреб
+            map.Add(44, CreditorsDemandRegistered_Queues.OutOfQueues); // РТКПовТрТреб
             // Очередь с отклонёнными требованиями
-            map.Add(DemandMessageLinker.QueueDeferredRefusal, CreditorsDemandRegistered_Queues.Denial); // ОтлОтказ
+            map.Add(DemandMessageLinker.QueueDeferredRefusal, CreditorsDemandRegistered_Queues.Other); // ОтлОтказ
             
             return map;
         }

@@ -20,7 +20,7 @@ namespace EmailAndPropertyEstimates
         public EfrsbMessage ElrolorMessages { get; set; } = new EfrsbMessage();
     }
 
-    class EfrsbMessage
+    public class EfrsbMessage
     {
         /// <summary>
         /// Raw type name as received; GetMessageType parses it without regard to case.

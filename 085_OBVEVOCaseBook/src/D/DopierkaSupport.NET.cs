@@ -1,3 +1,4 @@
+using EmailAndPropertyEstimates;
 using Interop.Elrolor.Model;
 using System;
 
@@ -7,7 +8,7 @@ namespace D
     class EfrsbDemandWithMessages
     {
         public EfrsbDemandItem EfrsbDemand { get; set; } = new EfrsbDemandItem();
-        public B ElrolorMessages { get; set; } = new B();
+        public EfrsbMessage ElrolorMessages { get; set; } = new EfrsbMessage();
     }
     class EfrsbDemandItem
     {
