@@ -19,13 +19,13 @@ Public Class AccountTransaction
     ''' <summary>
     ''' Delete and StartEdit do nothing; the row is only changed through the property setters.
     ''' </summary>
-    Public Sub Delete(t As BLL.ITransaction) Implements Economic.Objects.IEconomicObjectBase.Delete
+    Public Sub Delete(t As BLL.ITransaction) Implements GALRIRIX.Economic.Objects.IAccountTransaction.Delete
     End Sub
 
-    Public Sub StartEdit(t As BLL.ITransaction) Implements Economic.Objects.IEconomicObjectBase.StartEdit
+    Public Sub StartEdit(t As BLL.ITransaction) Implements GALRIRIX.Economic.Objects.IAccountTransaction.StartEdit
     End Sub
 
-    Public ReadOnly Property Type As Type Implements Economic.Objects.IEconomicObjectBase.Type
+    Public ReadOnly Property Type As Type Implements GALRIRIX.Economic.Objects.IAccountTransaction.Type
         Get
             Return Me.[GetType]()
         End Get

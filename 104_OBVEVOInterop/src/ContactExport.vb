@@ -352,15 +352,15 @@ Namespace OBVEVO.Interop
                 End Get
             End Property
 
-            Public Function AddCustomField(ByVal em As GALRIRIX.Economic.Import.IEconomicItem, ByVal name As String, ByVal value As String) As GALRIRIX.Economic.Import.ICustomField Implements GALRIRIX.Economic.Import.IESHome.AddCustomField
+            Public Function AddCustomField(ByVal em As GALRIRIX.Economic.Import.IEconomicItem, ByVal name As String, ByVal value As String) As GALRIRIX.Economic.Import.ICustomField Implements GALRIRIX.Economic.Subjects.IESHome.AddCustomField
                 Return Nothing
             End Function
 
-            Public Sub PreviewRow(ByVal row As GALRIRIX.Economic.Import.PreviewRowBase) Implements GALRIRIX.Economic.Import.IESHome.PreviewRow
+            Public Sub PreviewRow(ByVal row As GALRIRIX.Economic.Import.PreviewRowBase) Implements GALRIRIX.Economic.Subjects.IESHome.PreviewRow
 
             End Sub
 
-            Public Sub ChangeFields(ByVal item As GALRIRIX.Economic.Import.IEconomicItem) Implements GALRIRIX.Economic.Import.IESHome.ChangeFields
+            Public Sub ChangeFields(ByVal item As GALRIRIX.Economic.Import.IEconomicItem) Implements GALRIRIX.Economic.Subjects.IESHome.ChangeFields
 
             End Sub
         End Class

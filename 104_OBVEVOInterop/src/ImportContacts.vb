@@ -146,7 +146,7 @@ Public Class ContactsHome
     ''' The wrapper type follows the imported item's type, not the stored row's type. Returns
     ''' Nothing when no contact matches.
     ''' </summary>
-    Function FindDuplicate(em As IEconomicItem) As IEconomicItem Implements IESHome.FindDuplicate
+    Function FindDuplicate(em As IEconomicItem) As IEconomicItem Implements Subjects.IESHome.FindDuplicate
         Dim isNP As Boolean = GetType(INaturalPerson).IsAssignableFrom(em.Type)
         Dim name As String = String.Empty
         Dim INN As String = String.Empty
@@ -199,7 +199,7 @@ Public Class ContactsHome
         End If
     End Function
 
-    Public ReadOnly Property EconomicItems As IList Implements Import.IHome.EconomicItems
+    Public ReadOnly Property EconomicItems As IList Implements Subjects.IESHome.EconomicItems
         Get
             Return Nothing
         End Get
@@ -208,7 +208,7 @@ Public Class ContactsHome
     ''' <summary>
     ''' Always True, and assigned values are ignored.
     ''' </summary>
-    Public Property UseInitialForDuplicates As Boolean Implements Import.IHome.UseInitialForDuplicates
+    Public Property UseInitialForDuplicates As Boolean Implements Subjects.IESHome.UseInitialForDuplicates
         Get
             Return True
         End Get
@@ -217,24 +217,24 @@ Public Class ContactsHome
         End Set
     End Property
 
-    Public ReadOnly Property AddedItems As IList Implements Import.IHome.AddedItems
+    Public ReadOnly Property AddedItems As IList Implements Subjects.IESHome.AddedItems
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Function AddCustomField(em As Import.IEconomicItem, name As String, value As String) As Import.ICustomField Implements Import.IHome.AddCustomField
+    Public Function AddCustomField(em As Import.IEconomicItem, name As String, value As String) As Import.ICustomField Implements Subjects.IESHome.AddCustomField
         Return Nothing
     End Function
 
-    Public Sub PreviewRow(row As Import.PreviewRowBase) Implements Import.IHome.PreviewRow
+    Public Sub PreviewRow(row As Import.PreviewRowBase) Implements Subjects.IESHome.PreviewRow
     End Sub
 
     ''' <summary>
     ''' Copies only the first bank account into the flat bank fields of a legal person. Bank fields
     ''' stay unchanged when Bank or BankInfo is Nothing. Natural persons are left alone.
     ''' </summary>
-    Public Sub ChangeFields(item As IEconomicItem) Implements Import.IHome.ChangeFields
+    Public Sub ChangeFields(item As IEconomicItem) Implements Subjects.IESHome.ChangeFields
         If TypeOf item Is OBVEVO.Interop.LegalPerson Then
             Dim lp As LegalPerson = item
             If LP.BankAccounts.Count > 0 Then

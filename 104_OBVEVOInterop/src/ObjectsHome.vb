@@ -94,34 +94,34 @@ Public MustInherit Class ObjectsHome
         Return i
     End Function
 
-    Public Function FindDuplicate(em As Economic.Import.IEconomicItem) As Economic.Import.IEconomicItem Implements Economic.Import.IEconomicObject.FindDuplicate
+    Public Function FindDuplicate(em As Economic.Import.IEconomicItem) As Economic.Import.IEconomicItem Implements Economic.Objects.IEOHome.FindDuplicate
         ' Always Nothing, so no imported item is treated as a duplicate.
         Return Nothing
     End Function
 
-    Public ReadOnly Property EconomicItems As System.Collections.IList Implements Economic.Import.IEconomicObject.EconomicItems
+    Public ReadOnly Property EconomicItems As System.Collections.IList Implements Economic.Objects.IEOHome.EconomicItems
         Get
             Return Nothing
         End Get
     End Property
 
-    Public ReadOnly Property AddedItems As System.Collections.IList Implements Economic.Import.IEconomicObject.AddedItems
+    Public ReadOnly Property AddedItems As System.Collections.IList Implements Economic.Objects.IEOHome.AddedItems
         Get
             Return Nothing
         End Get
     End Property
 
-    Public ReadOnly Property CustomFields As System.Collections.IList Implements Economic.Import.IEconomicObject.CustomFields
+    Public ReadOnly Property CustomFields As System.Collections.IList Implements Economic.Objects.IEOHome.CustomFields
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Function AddCustomField(em As Economic.Import.IEconomicItem, name As String, value As String) As Economic.Import.ICustomField Implements Economic.Import.IEconomicObject.AddCustomField
+    Public Function AddCustomField(em As Economic.Import.IEconomicItem, name As String, value As String) As Economic.Import.ICustomField Implements Economic.Objects.IEOHome.AddCustomField
         Return Nothing
     End Function
 
-    Public Sub PreviewRow(row As Economic.Import.PreviewRowBase) Implements Economic.Import.IEconomicObject.PreviewRow
+    Public Sub PreviewRow(row As Economic.Import.PreviewRowBase) Implements Economic.Objects.IEOHome.PreviewRow
         DoPreviewRow(row)
     End Sub
 
@@ -144,7 +144,7 @@ Public MustInherit Class ObjectsHome
         Return account
     End Function
 
-    Public Sub ChangeFields(item As GALRIRIX.Economic.Import.IEconomicItem) Implements GALRIRIX.Economic.Import.IEconomicObject.ChangeFields
+    Public Sub ChangeFields(item As GALRIRIX.Economic.Import.IEconomicItem) Implements GALRIRIX.Economic.Objects.IEOHome.ChangeFields
     End Sub
 End Class
 

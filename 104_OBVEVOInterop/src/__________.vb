@@ -173,7 +173,7 @@ Public Class ContactPerson
         End Set
     End Property
 
-    Public ReadOnly Property Chief() As Economic.Subjects.IChiefInfo Implements Economic.Subjects.IRussianTaxInfo.Chief
+    Public ReadOnly Property Chief() As Economic.Subjects.IChiefInfo Implements Economic.Subjects.IManaged.Chief
         Get
             ' A new mock is returned on every call, so values set on it are not stored in the row.
             Return New GALRIRIX.Economic.Subjects.Mock.ChiefInfo
@@ -271,7 +271,7 @@ Public Class LegalPerson
         End Set
     End Property
 
-    Public Property BankName() As String Implements GALRIRIX.Economic.Subjects.IAdditionalDataLegalPerson.BankName
+    Public Property BankName() As String
         Get
             Return _contact.bank_name
         End Get
@@ -281,7 +281,7 @@ Public Class LegalPerson
     End Property
 
 
-    Public Property BankBranchName() As String Implements GALRIRIX.Economic.Subjects.IAdditionalDataLegalPerson.BankBranchName
+    Public Property BankBranchName() As String
         Get
             Return _contact.bank_branch_name
         End Get
@@ -291,7 +291,7 @@ Public Class LegalPerson
     End Property
 
 
-    Public Property BankBIK() As String Implements GALRIRIX.Economic.Subjects.IAdditionalDataLegalPerson.BankBIK
+    Public Property BankBIK() As String
         Get
             Return _contact.bank_bik
         End Get
@@ -300,7 +300,7 @@ Public Class LegalPerson
         End Set
     End Property
 
-    Public Property BankKS() As String Implements GALRIRIX.Economic.Subjects.IAdditionalDataLegalPerson.BankKS
+    Public Property BankKS() As String
         Get
             Return _contact.bank_korrschet
         End Get
@@ -309,7 +309,7 @@ Public Class LegalPerson
         End Set
     End Property
 
-    Public Property BankRS() As String Implements GALRIRIX.Economic.Subjects.IAdditionalDataLegalPerson.BankRS
+    Public Property BankRS() As String
         Get
             Return _contact.bank_schet
         End Get

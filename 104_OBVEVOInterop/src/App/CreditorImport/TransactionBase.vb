@@ -23,7 +23,7 @@ Friend MustInherit Class TransactionBase
         StartTransaction()
     End Sub
 
-    Public Function StartTransaction() As CS.BLL.ITransaction Implements CS.BLL.IHome.StartTransaction
+    Public Function StartTransaction() As CS.BLL.ITransaction Implements CS.BLL.ITransaction.StartTransaction
         'Начало транзакции
         _transaction = _connection.BeginTransaction(IsolationLevel.ReadCommitted)
         Return Me
