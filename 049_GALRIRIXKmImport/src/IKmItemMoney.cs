@@ -3,9 +3,9 @@ using GALRIRIX.Interop.Application1C.Interfaces;
 namespace GALRIRIX.KmImport
 {
     /// <summary>
-    /// Does not extend IKmItem; to get name and price, cast to KmItem or IKmItem.
+    /// Money-specific fields over the common IKmItem ones (name, price).
     /// </summary>
-    public interface IKmItemMoney
+    public interface IKmItemMoney : IKmItem
     {
 
         #region Methods

@@ -130,7 +130,7 @@ Namespace OBVEVO.Interop
             End Try
 
             Return _
-                Me.ProcArgs.State = State.Ready
+                Me.ProcArgs.State = State.EndProcess
         End Function
 
         Private Sub ImportBank()
@@ -507,7 +507,7 @@ Namespace OBVEVO.Interop
 
                 'Импорт контрагентов
                 ImportContact()
-                ProcArgs.State = State.Ready
+                ProcArgs.State = State.EndProcess
             Catch ex As Exception
                 Me.ErrorThread(ex)
             Finally
@@ -521,7 +521,7 @@ Namespace OBVEVO.Interop
                 End If
                 m_writeLog.WriteLogText("")
                 ' On Failure the message of ThreadException is logged instead of the success line.
-                If ProcArgs.State = State.Failure Then
+                If ProcArgs.State = State.ErrorProcess Then
                     m_writeLog.WriteLogText(Me.ThreadException.Message)
                     m_writeLog.WriteLogText("Импорт из 1С закончен.")
                 Else

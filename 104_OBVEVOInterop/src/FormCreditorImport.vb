@@ -105,7 +105,7 @@ Public Class FormCreditorImport
         e.Cancel = Not Me.btnCancel.Enabled
 
         ' While an import object exists, closing only asks it to cancel and keeps the form open.
-        ' The form closes later, when ThreadProc_Changed gets State.Cancel and clears
+        ' The form closes later, when ThreadProc_Changed gets State.CancelProcess and clears
         ' _importCreditor.
         If Not _importCreditor Is Nothing Then
             _importCreditor.Cancel(Me)
@@ -229,7 +229,7 @@ Public Class FormCreditorImport
                             ByVal [state] As State)
         ' Completed changes no icons. Index 0 marks the running stage, 1 a finished one and 2 a
         ' failed one.
-        If [state] = State.Completed Then Exit Sub
+        If [state] = State.EndProcess Then Exit Sub
 
         ' With an empty image list only the label fonts and colours change.
         Dim hasImages As Boolean = Not Me.ImageList1.Images Is Nothing AndAlso _
@@ -240,7 +240,7 @@ Public Class FormCreditorImport
                 Case 0
                     If hasImages Then Me.PictureBox1.Image = Me.ImageList1.Images(0)
                     Me.Label2.Font = New Font(Me.Label2.Font, FontStyle.Bold)
-                    If [state] = Sys.State.Error Then
+                    If [state] = Sys.State.ErrorProcess Then
                         If hasImages Then Me.PictureBox1.Image = Me.ImageList1.Images(2)
                         Me.Label2.ForeColor = Color.Red
                     End If
@@ -251,7 +251,7 @@ Public Class FormCreditorImport
 
                     If hasImages Then Me.PictureBox2.Image = Me.ImageList1.Images(0)
                     Me.Label3.Font = New Font(Me.Label3.Font, FontStyle.Bold)
-                    If [state] = Sys.State.Error Then
+                    If [state] = Sys.State.ErrorProcess Then
                         If hasImages Then Me.PictureBox2.Image = Me.ImageList1.Images(2)
                         Me.Label3.ForeColor = Color.Red
                     End If
@@ -290,7 +290,7 @@ Public Class FormCreditorImport
         Me.btnNext.Enabled = e.CanCanceled
 
         Select Case e.State
-            Case Sys.State.Cancel
+            Case Sys.State.CancelProcess
                 ' Clear the reference before Close, otherwise Closing would call Cancel again and
                 ' refuse to close.
                 _importCreditor = Nothing
@@ -298,9 +298,9 @@ Public Class FormCreditorImport
                 Me.btnNext.Enabled = True
                 _canBreak = True
                 Me.Close()
-            Case Sys.State.Created
+            Case Sys.State.StartProcess
 
-            Case Sys.State.Error
+            Case Sys.State.ErrorProcess
                 ' Read ThreadException before the reference is cleared below.
                 _importException = _importCreditor.ThreadException
                 Me.btnCancel.Enabled = True
@@ -309,7 +309,7 @@ Public Class FormCreditorImport
                 Me.LabelInfo.Text = _importException.Message
                 _canBreak = True
                 Me.Close()
-            Case Sys.State.Completed
+            Case Sys.State.EndProcess
                 _importCreditor = Nothing
                 Me.Close()
         End Select

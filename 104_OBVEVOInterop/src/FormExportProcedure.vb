@@ -234,7 +234,7 @@ End Sub
         End If
 
         Select Case e.State
-            Case State.Error
+            Case State.ErrorProcess
                 Me.ProgressBar.Value = Me.ProgressBar.Maximum
                 Me.lblInfo.Text = "Экспорт завершился с ошибкой"
                 Me.btnCancel.Enabled = True
@@ -245,7 +245,7 @@ End Sub
                     Common.Alert.Warning(Me, String.Format("Произошла ошибка во время экспорта процедуры. Причина - ""{0}"".", e.Message))
                 End If
 
-            Case State.Finished
+            Case State.EndProcess
                 Me.ProgressBar.Value = Me.ProgressBar.Maximum
                 Me.lblInfo.Text = "Экспорт успешно завершен"
                 Me.btnCancel.Text = "Закрыть"

@@ -403,13 +403,13 @@ Public Class FormImportProcedure
 
         ' Either outcome turns Cancel into Close, which FormClosing reads to skip cancelling.
         Select Case e.State
-            Case Sys.State.Failed
+            Case Sys.State.ErrorProcess
                 ProgressBar.Value = ProgressBar.Maximum
                 lblInfo.Text = "Импорт завершился с ошибкой"
                 btnCancel.Enabled = True
                 btnCancel.Text = "Закрыть"
                 btnNext.Enabled = False
-            Case Sys.State.Succeeded
+            Case Sys.State.EndProcess
                 ProgressBar.Value = ProgressBar.Maximum
                 lblInfo.Text = "Импорт успешно завершен"
                 btnCancel.Text = "Закрыть"

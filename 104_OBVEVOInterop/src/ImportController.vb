@@ -29,9 +29,9 @@ Namespace OBVEVO.Interop
         End Sub
 
         Public Sub StartImport(ByVal ExcelFileName As String, ByVal SelectKmType As GALRIRIX.KmImport.typeKM, ByVal ItemAssistantGroup As Data.ItemGroupDS.ItemGroupRow)
-            ' State stays Active unless the worker thread starts. Only then does it become Off,
+            ' State stays EndProcess unless the worker thread starts. Only then does it become StartProcess,
             ' which StartImportAndJoin checks.
-            MyBase.ProcArgs.State = Sys.State.Active
+            MyBase.ProcArgs.State = Sys.State.EndProcess
             LogWriter = New Common.WriteLog
             m_ExcelFileName = ExcelFileName
             m_ItemAssistantGroup = ItemAssistantGroup
@@ -75,7 +75,7 @@ Namespace OBVEVO.Interop
                     m_DocParser.DocReader.Close()
                 Else
                     MyBase.CurrentThread.Start()
-                    MyBase.ProcArgs.State = Sys.State.Off
+                    MyBase.ProcArgs.State = Sys.State.StartProcess
                 End If
 
             Catch ex As System.IO.FileLoadException
@@ -99,7 +99,7 @@ Namespace OBVEVO.Interop
             StartImport(ExcelFileName, SelectKmType, ItemAssistantGroup)
             ' Only a started thread is joined. After a rejected file or an open error the thread
             ' was never started, and Join would throw ThreadStateException.
-            If MyBase.ProcArgs.State = Sys.State.Off Then
+            If MyBase.ProcArgs.State = Sys.State.StartProcess Then
                 MyBase.CurrentThread.Join()
             End If
         End Sub
@@ -119,7 +119,7 @@ Namespace OBVEVO.Interop
             Finally
                 ' Runs even if the import throws, so the state always moves off Off when the
                 ' worker ends.
-                MyBase.ProcArgs.State = Sys.State.Cancel
+                MyBase.ProcArgs.State = Sys.State.CancelProcess
             End Try
         End Sub
 
@@ -137,7 +137,7 @@ Namespace OBVEVO.Interop
                 LogWriter.WriteLogText("Импорт дебиторской задолженности завершен.")
                 LogWriter.WriteLogText("Импорт конкурсной массы завершен.")
             Finally
-                MyBase.ProcArgs.State = Sys.State.Cancel
+                MyBase.ProcArgs.State = Sys.State.CancelProcess
             End Try
         End Sub
 
@@ -153,7 +153,7 @@ Namespace OBVEVO.Interop
 
                 LogWriter.WriteLogText("Импорт конкурсной массы завершен.")
             Finally
-                MyBase.ProcArgs.State = Sys.State.Cancel
+                MyBase.ProcArgs.State = Sys.State.CancelProcess
             End Try
 
         End Sub
@@ -203,7 +203,7 @@ Namespace OBVEVO.Interop
                 LogWriter.WriteLogText(String.Format("Дальнейшее продолжение импорта не возможно."))
                 LogWriter.WriteLogText(String.Format("Импортированные объекты не добавлены."))
 
-                MyBase.ProcArgs.State = Sys.State.Cancel
+                MyBase.ProcArgs.State = Sys.State.CancelProcess
                 Return
 
             Finally

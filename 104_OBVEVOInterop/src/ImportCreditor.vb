@@ -100,7 +100,7 @@ Namespace OBVEVO.Interop
                     _log.WriteLogText("Не найден файл реестра: " & fileName)
                     _log.WriteLogText("")
                     _log.WriteLogText("Импорт закончен.")
-                    Me.ProcArgs.State = Common.CS.Sys.State.Finish
+                    Me.ProcArgs.State = Common.CS.Sys.State.EndProcess
                     Exit Sub
                 End If
 
@@ -124,7 +124,7 @@ Namespace OBVEVO.Interop
                 ' every path ends with State set to Finish.
                 _log.WriteLogText("")
                 _log.WriteLogText("Импорт закончен.")
-                Me.ProcArgs.State = Common.CS.Sys.State.Finish
+                Me.ProcArgs.State = Common.CS.Sys.State.EndProcess
             End Try
 
         End Sub
@@ -153,7 +153,7 @@ Namespace OBVEVO.Interop
                     ' Прервать процесс.. 
                     If Me.ThreadCanceled Then
 
-                        Me.ProcArgs.State = Common.CS.Sys.State.Cancel
+                        Me.ProcArgs.State = Common.CS.Sys.State.CancelProcess
 
                         Return False
                     End If

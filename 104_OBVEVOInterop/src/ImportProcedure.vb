@@ -103,7 +103,7 @@ Public Class ImportProcedure
     Public Sub ImportCancel()
         Me._importEvent.Reset()
 
-        Me.ProcArgs.State = State.Canceled
+        Me.ProcArgs.State = State.CancelProcess
         Me.ProcArgs.CanCanceled = True
 
         ' The rollback happens before the thread is aborted, so no open transaction is left on the
@@ -141,12 +141,12 @@ Public Class ImportProcedure
                 _writeLog.WriteLogText("")
                 _writeLog.WriteLogText("Импорт закончен.")
 
-                Me.ProcArgs.State = State.Finished
+                Me.ProcArgs.State = State.EndProcess
 
                 Return
             End If
 
-            Me.ProcArgs.State = State.Running
+            Me.ProcArgs.State = State.StartProcess
             Me.ProcArgs.Count = 10
 
 
@@ -202,7 +202,7 @@ Public Class ImportProcedure
             Me.ProcArgs.Count += 30
             prEv.Close()
 
-            Me.ProcArgs.State = State.Finished
+            Me.ProcArgs.State = State.EndProcess
             _log.Info("Импорт закончен.")
 
             _writeLog.WriteLogText("")
@@ -210,7 +210,7 @@ Public Class ImportProcedure
         Catch ex As Exception
             ' Any error, including a failure while reading or converting the file, ends in the
             ' Failed state with its message shown to the user.
-            Me.ProcArgs.State = State.Failed
+            Me.ProcArgs.State = State.ErrorProcess
             Me.ProcArgs.Message = ex.Message
 
             _log.Error("Произошла ошибка во время импорта процедуры:", ex)

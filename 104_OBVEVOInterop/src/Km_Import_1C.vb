@@ -275,7 +275,7 @@ Namespace OBVEVO.Interop
                 Dim Frm As New FormProgress("Импорт " & message & " из 1С", Me)
                 Frm.ShowDialog(CType(Owner, Form))
 
-                If ProcArgs.State = State.Canceled Then
+                If ProcArgs.State = State.CancelProcess Then
                     logRep.WriteLogText("Импорт " & message & " отменен пользователем.")
                     Return False
                 End If
@@ -310,7 +310,7 @@ Namespace OBVEVO.Interop
                     If Me._inPause Then
                         Me.PauseSignal.WaitOne()
                     End If
-                    If ProcArgs.State = State.Canceled Then
+                    If ProcArgs.State = State.CancelProcess Then
                         Exit Sub
                     End If
 
@@ -320,7 +320,7 @@ Namespace OBVEVO.Interop
                     If Me._inPause Then
                         Me.PauseSignal.WaitOne()
                     End If
-                    If ProcArgs.State = State.Canceled Then
+                    If ProcArgs.State = State.CancelProcess Then
                         Exit Sub
                     End If
 
@@ -331,7 +331,7 @@ Namespace OBVEVO.Interop
             Finally
                 ' Runs on normal end, cancel and exception alike, so the state always ends
                 ' Terminated.
-                ProcArgs.State = OBVEVO.Common.CS.Sys.State.Terminated
+                ProcArgs.State = OBVEVO.Common.CS.Sys.State.EndProcess
             End Try
         End Sub
         ''' <summary>
@@ -370,7 +370,7 @@ Namespace OBVEVO.Interop
             Me._inPause = True
             Me.ThreadCanceled = Alert.YesNo(form, "Вы действительно хотите прервать процесс?")
             If Me.ThreadCanceled Then
-                ProcArgs.State = OBVEVO.Common.CS.Sys.State.Canceled
+                ProcArgs.State = OBVEVO.Common.CS.Sys.State.CancelProcess
             End If
             Me._inPause = False
             PauseSignal.Set()

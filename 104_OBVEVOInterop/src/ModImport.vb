@@ -80,7 +80,7 @@ Public Class UCIncome
     ''' reuses it.
     ''' </summary>
     Public Shared Function DialogGetPayment() As String
-        Dim f As New Lookup.StandartLookup.FormLookup(New LookupSettings("Выбор контрагента", _
+        Dim f As New UIBase.Lookup.StandartLookup.FormLookup(New LookupSettings("Выбор контрагента", _
                                                                          New LookupFilter() {LSuiteFilters.ContactsAndChildren}, Nothing))
         If f.ShowDialog() = DialogResult.OK Then
             Dim row As ContactDS.ContactRow = f.MyState.SelectItem
@@ -90,7 +90,7 @@ Public Class UCIncome
         End If
     End Function
     Public Shared Function DialogGetCategory() As String
-        Dim f As New Lookup.StandartLookup.FormLookup(New LookupSettings("Выбрать вид дохода", New LookupFilter() {LFilters.CategoriesIncomes}, Nothing))
+        Dim f As New UIBase.Lookup.StandartLookup.FormLookup(New LookupSettings("Выбрать вид дохода", New LookupFilter() {LFilters.CategoriesIncomes}, Nothing))
         If f.ShowDialog() = DialogResult.OK Then
             Dim row As AccountDS.AccountCategoryRow = f.MyState.SelectItem
             Return row.category_name
@@ -105,7 +105,7 @@ Public Class UCIncome
     ''' deptor_account_id.
     ''' </summary>
     Public Shared Function DialogDeptorAccount() As Object
-        Dim f As New Lookup.StandartLookup.FormLookup(New LookupSettings("Выбор банковского счета", New LookupFilter() {LFilters.DeptorAccount}, Nothing))
+        Dim f As New UIBase.Lookup.StandartLookup.FormLookup(New LookupSettings("Выбор банковского счета", New LookupFilter() {LFilters.DeptorAccount}, Nothing))
         If f.ShowDialog() = DialogResult.OK Then
             Dim row As DeptorAccountDS.DeptorAccountRow = f.MyState.SelectItem
             Dim view As String = String.Format("{0} - {1}", row.bank_fullname, row.account)
@@ -142,7 +142,7 @@ Public Class UCOutcome
 
     Protected Overrides Function GetCategory() As String
         ' Offers expense categories, where the income panel offers income categories.
-        Dim f As New Lookup.StandartLookup.FormLookup(New LookupSettings("Выбрать вид расхода", New LookupFilter() {LFilters.CategoriesExpences}, Nothing))
+        Dim f As New UIBase.Lookup.StandartLookup.FormLookup(New LookupSettings("Выбрать вид расхода", New LookupFilter() {LFilters.CategoriesExpences}, Nothing))
         If f.ShowDialog() = DialogResult.OK Then
             Dim row As AccountDS.AccountCategoryRow = f.MyState.SelectItem
             Return row.category_name
@@ -159,7 +159,7 @@ Public Class UCOutcome
     ''' Only the expense panel asks for a spending purpose.
     ''' </summary>
     Protected Overrides Function GetSubcategory() As String
-        Dim f As New Lookup.StandartLookup.FormLookup(New LookupSettings("Выбрать цель расхода", New LookupFilter() {LFilters.CategoriesDebits}, Nothing))
+        Dim f As New UIBase.Lookup.StandartLookup.FormLookup(New LookupSettings("Выбрать цель расхода", New LookupFilter() {LFilters.CategoriesDebits}, Nothing))
         If f.ShowDialog() = DialogResult.OK Then
             Dim row As AccountDS.AccountCategoryRow = f.MyState.SelectItem
             Return row.category_name

@@ -100,7 +100,7 @@ Public Class ProcedureExport
     Public Sub ExportCancel(ByVal form As Form)
         ExportEnd.Reset()
         Writer.Close()
-        ProcArgs.State = Common.CS.Sys.State.Cancel
+        ProcArgs.State = Common.CS.Sys.State.CancelProcess
         ProcArgs.CanCanceled = True
         ' Abort raises ThreadAbortException in the worker, so its Finally block still writes the
         ' closing log lines.
@@ -140,7 +140,7 @@ Public Class ProcedureExport
             Dim ExportEnd As ManualResetEvent = CType(objectToEvent, ManualResetEvent)
             ' Once a run has set State to Success, later runs on the same instance skip the export
             ' but still write the closing log lines in Finally.
-            If ProcArgs.State.ToString() <> OBVEVO.Common.CS.Sys.State.Success.ToString Then
+            If ProcArgs.State.ToString() <> OBVEVO.Common.CS.Sys.State.EndProcess.ToString Then
                 WriterLog.WriteLogText("Экспорт процедуры")
                 Log.Info("Начат экспорт процедуры")
                 WriterLog.WriteLogText("")
@@ -154,7 +154,7 @@ Public Class ProcedureExport
                 Writer = XmlWriter.Create(_filename, Xmlwsettings)
 
                 'Собираем данные из базы
-                ProcArgs.State = OBVEVO.Common.CS.Sys.State.Loading
+                ProcArgs.State = OBVEVO.Common.CS.Sys.State.StartProcess
                 '  Инициализируем прогресбар
                 ProcArgs.Count = 4
                 'Запись данных процедуры
@@ -164,13 +164,13 @@ Public Class ProcedureExport
                 ' Closing flushes the writer before State becomes Success, so Success is only set
                 ' once all output has been written to the file.
                 Writer.Close()
-                ProcArgs.State = CS.Sys.State.Success
+                ProcArgs.State = CS.Sys.State.EndProcess
                 ExportEnd.Close()
                 Log.Info("Экспорт завершён")
             End If
 
         Catch ex As Exception
-            ProcArgs.State = OBVEVO.Common.CS.Sys.State.Error
+            ProcArgs.State = OBVEVO.Common.CS.Sys.State.ErrorProcess
             Log.Error("Произошла ошибка во время экспорта процедуры:", ex)
             WriterLog.WriteLogText("Произошла ошибка:")
             WriterLog.WriteLogText(ex.Message)

@@ -13,10 +13,10 @@ Public MustInherit Class BaseKmImportBO
     Protected ReadOnly _ManProcID As Guid
 
     ''' <summary>Датасет с записями которые уже есть.</summary>
-    Protected m_ExistItemKm As DataSet
+    Protected m_ExistItemKm As Object
 
     ''' <summary>Датасет с записями которые будут добавлены.</summary>
-    Protected m_NewItemKm As DataSet
+    Protected m_NewItemKm As Object
 
     ''' <summary>Объект для запись итогов импорта</summary>
     Protected _logReport As WriteLog

@@ -227,7 +227,7 @@ Namespace OBVEVO.Interop.KmImport
                 Select Case item_Money.MoneyType
                     Case MoneyAccountType.Cash
                         NewItem.type6 = 0
-                    Case MoneyAccountType.CashLess
+                    Case MoneyAccountType.BANK
                         'у предприятия может быть несколько р/с в одном банке, нужно максимально уточнить
                         Dim drArray As ContactDS.ContactRow =
                             CType(_ContactDS.Contact.Select(String.Format("middlename='{0}' and firstname='{1}'",
