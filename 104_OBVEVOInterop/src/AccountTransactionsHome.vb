@@ -64,11 +64,11 @@ Public Class AccountTransactionsHome
                 ' Only the unpaid current tax, loan and basic groups map to a debtor account type.
                 ' Any other group yields Nothing.
                 Select Case account.account_group
-                    Case AccountingGroupsEnum.accCurrTaxUnpayed
+                    Case AccountingGroupsEnum.Makings
                         deptor_account = GetDeptorAccount(deptor_account_ds, DBCommon.AccountTypeEnum.Earnest)
-                    Case AccountingGroupsEnum.accLoan
+                    Case AccountingGroupsEnum.Mortgage
                         deptor_account = GetDeptorAccount(deptor_account_ds, DBCommon.AccountTypeEnum.Pledge)
-                    Case AccountingGroupsEnum.accBasic
+                    Case AccountingGroupsEnum.DebtorsFounds
                         deptor_account = GetDeptorAccount(deptor_account_ds, DBCommon.AccountTypeEnum.Main)
                 End Select
             End If

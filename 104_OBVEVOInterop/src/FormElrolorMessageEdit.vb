@@ -191,7 +191,7 @@ Public Class FormElrolorMessageEdit
                 Controllers.EfrsbMessageSettingsController.OpenFormWithSavingInDB(
                     messageAdapter.ManProcRow.manproc_id, messageAdapter.EfrsbMessageSettingsInfo, Me)
         ' Statistics are recorded even when the settings form returns Nothing.
-        SendElrolorMessageStatistic(DMStatisticSections.ЕФРСБ_НастройкиВКарточкеДела)
+        SendElrolorMessageStatistic(DMStatisticSections.OpenEfrsbMessageSettingsFormByButton)
         ' Nothing leaves the current text and settings untouched.
         If efrsbInfo Is Nothing Then
             Return

@@ -250,7 +250,7 @@ Public Class FormImportProcedure
         If Common.Common.g_IsProPlus Then
             Dim manager As Data.ManagerDS.ManagerRow = CType(row, Data.ManagerDS.ManagerRow)
 
-            linkChooseManager.txtText.Text = GARTARO.Common.StringUtils.FullName(manager.firstname, manager.middlename, manager.lastname)
+            linkChooseManager.txtText.Text = Common.StringUtils.FullName(manager.firstname, manager.middlename, manager.lastname)
             linkChooseManager.txtText.BackColor = Color.White
             btnNext.Enabled = True
             _managerID = manager.manager_id

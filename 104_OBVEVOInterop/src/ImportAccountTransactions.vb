@@ -33,12 +33,12 @@ Public Class ImportAccountTransactions
         Return result
     End Function
     ''' <summary>
-    ''' Returns the first account in the accBasic group, or Nothing when there is none.
+    ''' Returns the first account in the DebtorsFounds (main) group, or Nothing when there is none.
     ''' </summary>
     Private Function GetDefaultAccount(manproc_id As Guid) As AccountDS.AccountRow
         Dim ds As AccountDS = BO.AccountBO.GetAll(manproc_id, Nothing, Nothing)
         For Each row As AccountDS.AccountRow In ds.Account
-            If (Not row.Isaccount_groupNull AndAlso row.account_group = AccountingGroupsEnum.accBasic) Then
+            If (Not row.Isaccount_groupNull AndAlso row.account_group = AccountingGroupsEnum.DebtorsFounds) Then
                 Return row
             End If
         Next

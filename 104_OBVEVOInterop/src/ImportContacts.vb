@@ -171,14 +171,14 @@ Public Class ContactsHome
         If Not GetType(INaturalPerson).IsAssignableFrom(item.Type) Then
             Dim lp As ILegalPerson = item
             name = lp.Name
-            inn = lp.INN
+            inn = CType(lp, IRussianTaxInfo).INN
         Else
             Dim np As INaturalPerson = item
             If (Not String.IsNullOrEmpty(np.LastName)) Then name = np.LastName.Trim()
             If (Not String.IsNullOrEmpty(np.FirstName)) Then name += " " + np.FirstName.Trim()
             If (Not String.IsNullOrEmpty(np.MiddleName)) Then name += " " + np.MiddleName.Trim()
             name = name.Trim()
-            inn = np.INN
+            inn = CType(np, IRussianTaxInfo).INN
         End If
     End Sub
     ''' <summary>

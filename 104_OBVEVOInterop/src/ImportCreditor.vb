@@ -178,7 +178,7 @@ Namespace OBVEVO.Interop
 
                 If errorTables.Count > 0 Then
                     _log.WriteLogText("В документе не найдены следующие таблицы:")
-                    _log.WriteLogText(errorTables)
+                    _log.WriteLogText(String.Join(Environment.NewLine, errorTables.ToArray()))
                     _log.WriteLogText("")
                 End If
 

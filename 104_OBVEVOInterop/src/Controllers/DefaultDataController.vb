@@ -14,10 +14,10 @@ Namespace OBVEVO.Interop.Controllers
             Dim account As AccountDS.AccountRow = AccountBO.NewAccountRow(accountDS)
             account.account_id = Guid.NewGuid()
             account.manproc_id = manProcId
-            ' Only the manager's own funds stay out of the report, and only MainAccount is marked
+            ' Only the manager's own funds stay out of the report, and only DebtorsFounds (the main account) is marked
             ' as main.
-            account.inreport = (accountType <> AccountingGroupsEnum.ManagerOwn)
-            account.is_main = (accountType = AccountingGroupsEnum.MainAccount)
+            account.inreport = (accountType <> AccountingGroupsEnum.OwnFoundsAU)
+            account.is_main = (accountType = AccountingGroupsEnum.DebtorsFounds)
             account.account_name = GetAccountNameByType(accountType)
             ' Stores the enum's integer value.
             account.account_group = CInt(accountType)
@@ -30,7 +30,7 @@ Namespace OBVEVO.Interop.Controllers
             row.transaction_id = Guid.NewGuid()
             row.account_id = account.account_id
             row.amount = 0
-            row.transaction_type = AccountTransactionType.BeginingBalance
+            row.transaction_type = DBCommon.AccountTransactionType.BeginingBalance
             ' All three dates use local time at the moment of the call.
             row.transaction_date = DateTime.Now
             row.payment_date = DateTime.Now
@@ -40,15 +40,15 @@ Namespace OBVEVO.Interop.Controllers
 
         Public Shared Function GetAccountNameByType(ByVal accountType As AccountingGroupsEnum) As String
             Select Case accountType
-                Case AccountingGroupsEnum.ManagerOwn
+                Case AccountingGroupsEnum.OwnFoundsAU
                     Return "Собственные средства АУ"
-                Case AccountingGroupsEnum.MainAccount
+                Case AccountingGroupsEnum.DebtorsFounds
                     Return "Основной"
-                Case AccountingGroupsEnum.Cash
+                Case AccountingGroupsEnum.Cashbox
                     Return "Касса"
-                Case AccountingGroupsEnum.CreditorCollateral
+                Case AccountingGroupsEnum.Mortgage
                     Return "Залоговый"
-                Case AccountingGroupsEnum.Earnest
+                Case AccountingGroupsEnum.Makings
                     Return "Задатки"
                 ' Types without a listed name get an empty account name.
                 Case Else

@@ -1216,8 +1216,8 @@ Namespace OBVEVO.Interop.Controllers
 		''' </summary>
 		Public Shared Sub AddDefaultDataIfNotExist(ByVal importProcedureData As ImportProcedureModel, ByVal importProcedureSetting As ImportProcedureSetting)
 			If Not importProcedureSetting.ImportAccountTransaction Then
-				DefaultDataController.AddNewAccount(importProcedureData.AccountDS, importProcedureData.ManProcId, Global.GARTARO.Domain.AccountingGroupsEnum.AccountCash)
-				DefaultDataController.AddNewAccount(importProcedureData.AccountDS, importProcedureData.ManProcId, Global.GARTARO.Domain.AccountingGroupsEnum.AccountMain)
+				DefaultDataController.AddNewAccount(importProcedureData.AccountDS, importProcedureData.ManProcId, Global.GARTARO.Domain.AccountingGroupsEnum.Cashbox)
+				DefaultDataController.AddNewAccount(importProcedureData.AccountDS, importProcedureData.ManProcId, Global.GARTARO.Domain.AccountingGroupsEnum.DebtorsFounds)
 				DefaultDataController.AddNewAccount(importProcedureData.AccountDS, importProcedureData.ManProcId, Global.GARTARO.Domain.AccountingGroupsEnum.AccountSpecialExpenses)
 				DefaultDataController.AddNewAccount(importProcedureData.AccountDS, importProcedureData.ManProcId, Global.GARTARO.Domain.AccountingGroupsEnum.AccountDepositary)
 				DefaultDataController.AddNewAccount(importProcedureData.AccountDS, importProcedureData.ManProcId, Global.GARTARO.Domain.AccountingGroupsEnum.AccountNsi)

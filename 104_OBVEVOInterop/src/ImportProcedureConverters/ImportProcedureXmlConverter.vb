@@ -167,7 +167,7 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
                             Dim version As String = reader.GetAttribute(0)
 
                             Dim resultVersion As Version = Nothing
-                            Version.TryParse(version, resultVersion)
+                            System.Version.TryParse(version, resultVersion)
 
                             ' Unparsable text gives Nothing, which the caller treats as no
                             ' conversion needed.

@@ -37,11 +37,11 @@ Class AccountTransactionCommit
         For Each row As AccountDS.AccountTransactionRow In _objectsHome.ds_account_tr.AccountTransaction
             ' Income rows are always stored with is_outcome_on_procedure False, before logging and
             ' the update.
-            If row.transaction_type = AccountDS.TransactionTypes.TR_TYPE_INCOME Then
+            If row.transaction_type = DBCommon.AccountingTypeEnum.Income Then
                 'полученные денежные средства не погашают дебиторку во всех случаях
                 row.is_outcome_on_procedure = False
             End If
-            If Not row.IspayerNull AndAlso row.transaction_type = AccountDS.TransactionTypes.TR_TYPE_INCOME Then
+            If Not row.IspayerNull AndAlso row.transaction_type = DBCommon.AccountingTypeEnum.Income Then
                 ' Payer must equal DebitorName exactly, with no trimming or case folding. Any
                 ' number of matches gives a single alert.
                 Dim deptorsDebtRow As List(Of DeptorsDebtDS.DeptorsDebtRow) = deptorDebtsDS.DeptorsDebt.Where(Function(r) r.DebitorName = row.payer).ToList()
