@@ -422,7 +422,7 @@ Namespace OBVEVO.Interop.FA
                         ' The value is rescaled from the file's unit to the analysis unit. For
                         ' example, 5234 * 1000 / 1000000 = 5.234. If MultiplierFa is 0,
                         ' Decimal.Divide throws, and the catch below logs it and skips the value.
-                        SetDbValue(bl, factor.ToString, Decimal.Divide(xmlValue * doc.Multiplier1C, MultiplierFa), DBTypeEnum.Decimal)
+                        SetDbValue(bl, "b" & CInt(factor), Decimal.Divide(xmlValue * doc.Multiplier1C, MultiplierFa), DBTypeEnum.Decimal)
                         ' All totals in the row are rebuilt from their parts after every single
                         ' write. So a total line taken from the XML never survives in the row, and
                         ' the row is always internally consistent.

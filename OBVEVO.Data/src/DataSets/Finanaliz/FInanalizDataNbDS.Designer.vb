@@ -1018,6 +1018,9 @@ Partial Public Class FInanalizDataNbDS
             Me.Columns.Add(Me.columnfinanaliz_id)
             Me.columnlease = New System.Data.DataColumn("lease", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnlease)
+            Me.Constraints.Add(New System.Data.UniqueConstraint("FinanalizDataNb_PK", New System.Data.DataColumn() {Me.columndata_id}, true))
+            Me.columndata_id.AllowDBNull = false
+            Me.columndata_id.Unique = true
         End Sub
         
         Public Function NewFinanalizDataNbRow() As FinanalizDataNbRow
