@@ -117,7 +117,7 @@ Namespace OBVEVO.Interop
                 LogWriter.WriteLogText("Импорт основных средств завершен.")
                 LogWriter.WriteLogText("Импорт конкурсной массы завершен.")
             Finally
-                ' Runs even if the import throws, so the state always moves off Off when the
+                ' Runs even if the import throws, so the state always moves off StartProcess when the
                 ' worker ends.
                 MyBase.ProcArgs.State = Sys.State.CancelProcess
             End Try

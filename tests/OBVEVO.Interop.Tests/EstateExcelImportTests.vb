@@ -1,0 +1,102 @@
+Imports Npgsql
+Imports OBVEVO.Common
+Imports OBVEVO.Data
+Imports OBVEVO.Interop
+Imports XL = Microsoft.Office.Interop.Excel
+
+''' <summary>
+''' The estate import from an Excel inventory form (ImportController with the fixed-assets parser)
+''' into a database made from Schema/ama-pg.sql. The server comes from AMA_TEST_PGHOST/PORT/USER/PASSWORD.
+''' </summary>
+Public Class EstateExcelImportTests
+    Implements IDisposable
+
+    Private Shared ReadOnly Host As String = Env("AMA_TEST_PGHOST", "localhost")
+    Private Shared ReadOnly Port As String = Env("AMA_TEST_PGPORT", "5432")
+    Private Shared ReadOnly User As String = Env("AMA_TEST_PGUSER", "postgres")
+    Private Shared ReadOnly Password As String = Env("AMA_TEST_PGPASSWORD", "postgres")
+    Private ReadOnly _database As String = "ama_interop_" & Guid.NewGuid().ToString("N")
+    Private ReadOnly _appData As String = Path.Combine(Path.GetTempPath(), "ama-interop-tests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _file As String = Path.Combine(Path.GetTempPath(), "estate-" & Guid.NewGuid().ToString("N") & ".xlsx")
+
+    Private Shared Function Env(name As String, defaultValue As String) As String
+        Dim value = Environment.GetEnvironmentVariable(name)
+        Return If(String.IsNullOrEmpty(value), defaultValue, value)
+    End Function
+
+    Private Shared Sub Execute(database As String, sql As String)
+        Dim builder As New NpgsqlConnectionStringBuilder() With {.Host = Host, .Port = Integer.Parse(Port), .Username = User, .Password = Password, .Database = database, .Pooling = False}
+        Using connection As New NpgsqlConnection(builder.ToString())
+            connection.Open()
+            Using command As New NpgsqlCommand(sql, connection)
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Public Sub New()
+        Execute("postgres", "CREATE DATABASE " & _database)
+        Execute(_database, File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")))
+        Dim folder = Path.Combine(_appData, "EvvoTo", "AMA")
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "settings.config"),
+            "<?xml version=""1.0"" encoding=""utf-8""?><settings><DBTYPE>PG</DBTYPE><DBSERVER>" & Host & "</DBSERVER><DBPORT>" & Port &
+            "</DBPORT><DBNAME>" & _database & "</DBNAME><DBUSER>" & User & "</DBUSER><DBPASSWORD>" & Password & "</DBPASSWORD><SSL>False</SSL></settings>")
+        Environment.SetEnvironmentVariable("APPDATA", _appData)
+        Settings.Instance.Reload()
+        DB.CloseDatabaseConnection()
+        Assert.True(DB.OpenDatabaseConnectionBySettingsConfig(False))
+    End Sub
+
+    Private Sub WriteSheet(ParamArray rows As Object()())
+        Dim app As New XL.ApplicationClass()
+        Dim book As XL.Workbook = app.Workbooks.Add()
+        Dim sheet As XL.Worksheet = CType(book.Sheets(1), XL.Worksheet)
+        For r As Integer = 0 To rows.Length - 1
+            For c As Integer = 0 To rows(r).Length - 1
+                If rows(r)(c) IsNot Nothing Then sheet.Cells(r + 1, c + 1) = rows(r)(c)
+            Next
+        Next
+        book.SaveAs(_file)
+        book.Close()
+    End Sub
+
+    <Fact>
+    Public Sub FixedAssetsFormIsImportedIntoTheChosenGroupAndNotTwiceByInventoryNumber()
+        WriteSheet(
+            New Object() {"Инвентаризационная опись основных средств"},
+            New Object() {"№ п/п", "Наименование, назначение и краткая характеристика объекта", "Год выпуска", "Номер", Nothing, "Фактическое наличие", Nothing, "По данным бухгалтерского учета", Nothing},
+            New Object() {Nothing, Nothing, Nothing, "инвентарный", "заводской", "количество", "стоимость, руб.", "количество", "стоимость, руб."},
+            New Object() {1, "Станок токарный", 2015, "ОС-001", "Z-77", 1, 150000, 1, 180000},
+            New Object() {2, "Автомобиль", 2018, Nothing, Nothing, 1, 900000, 1, 950000},
+            New Object() {3, "Компьютер", 2020, "ОС-003", Nothing, 0, 0, 2, 45000})
+        Dim manProcId = Guid.NewGuid()
+        Dim groups As New ItemGroupDS()
+        Dim group = groups.ItemGroup.NewItemGroupRow()
+        group.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.Equipment)
+        group.name = "Оборудование"
+
+        ' The second run of the same file finds both assets already in the estate.
+        For run As Integer = 1 To 2
+            Using controller As New ImportController(manProcId)
+                controller.StartImportAndJoin(_file, GALRIRIX.KmImport.typeKM.OS, group)
+            End Using
+        Next
+
+        ' The car has no inventory number and stays out.
+        Dim items = BO.ItemListBO.GetList(manProcId).ItemList.OrderBy(Function(i) i.item_number).ToList()
+        Assert.Equal({"ОС-001", "ОС-003"}, items.Select(Function(i) i.inventory_number).ToArray())
+        Assert.Equal({"Станок токарный", "Компьютер"}, items.Select(Function(i) i.name).ToArray())
+        Assert.True(items.All(Function(i) i.group_id = group.group_id AndAlso i.at_balance))
+        Assert.Equal(180000D, CDec(items(0).price_balance))
+        Assert.True(items(0).is_available)
+        Assert.False(items(1).is_available)
+        Assert.Equal(items(0).item_number + 1, items(1).item_number)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DB.CloseDatabaseConnection()
+        If File.Exists(_file) Then File.Delete(_file)
+        Execute("postgres", "DROP DATABASE IF EXISTS " & _database & " WITH (FORCE)")
+    End Sub
+End Class
