@@ -303,6 +303,13 @@ Namespace OBVEVO.Interop
                 End Get
             End Property
 
+            ''' <summary>The persons and organizations to export: the list EconomicItems hands the exporter.</summary>
+            Public ReadOnly Property Contragents() As System.Collections.IList
+                Get
+                    Return mItems
+                End Get
+            End Property
+
             ''' <summary>
             ''' Never reports a duplicate, so each imported record becomes a new item.
             ''' </summary>
