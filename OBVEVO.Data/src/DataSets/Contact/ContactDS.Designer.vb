@@ -2290,6 +2290,7 @@ Partial Public Class ContactDS
         
         Public Property phone() As String
             Get
+                If Me.IsphoneNull() Then Return String.Empty
                 Try 
                     Return CType(Me(Me.tableContact.phoneColumn),String)
                 Catch e As System.InvalidCastException

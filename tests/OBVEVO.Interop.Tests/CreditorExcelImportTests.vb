@@ -1,0 +1,61 @@
+Imports System.Threading
+Imports OBVEVO.Data
+Imports OBVEVO.Interop
+Imports XL = Microsoft.Office.Interop.Excel
+
+''' <summary>
+''' The import of creditors from a claims register in Excel (ImportCreditor, as the creditor import
+''' form runs it) in the mode that adds the register's creditors to the contacts.
+''' </summary>
+<Collection("database")>
+Public Class CreditorExcelImportTests
+    Implements IDisposable
+
+    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _file As String = Path.Combine(Path.GetTempPath(), "register-" & Guid.NewGuid().ToString("N") & ".xlsx")
+
+    Private Sub WriteSheet(ParamArray rows As Object()())
+        Dim app As New XL.ApplicationClass()
+        Dim book As XL.Workbook = app.Workbooks.Add()
+        Dim sheet As XL.Worksheet = CType(book.Sheets(1), XL.Worksheet)
+        For r As Integer = 0 To rows.Length - 1
+            For c As Integer = 0 To rows(r).Length - 1
+                If rows(r)(c) IsNot Nothing Then sheet.Cells(r + 1, c + 1) = rows(r)(c)
+            Next
+        Next
+        book.SaveAs(_file)
+        book.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CreditorsOfTableOneBecomeContactsOnceByName()
+        WriteSheet(
+            New Object() {"Реестр требований кредиторов"},
+            New Object() {"Таблица 1"},
+            New Object() {"№п/п", "Дата внесения записи о кредиторе", "№ кредитора по реестру", "Ф.И.О. кредитора", "Паспортные данные", "Адрес для направления почтовых уведомлений", "Банковские реквизиты", "Отметка о внесении изменений"},
+            New Object() {1, 2, 3, 4, 5, 6, 7, 8},
+            New Object() {1, "01.02.2020", 1, "Петров Петр Петрович", "4510 123456 выдан ОВД Тверского района", "125009, г. Москва, ул. Тверская, д. 1", Nothing, Nothing},
+            New Object() {2, "01.02.2020", 2, "Сидорова Анна Ивановна", "4511 654321 выдан ОВД Арбат", "119002, г. Москва, ул. Арбат, д. 2", Nothing, Nothing},
+            New Object() {3, "01.03.2020", 3, "Петров Петр Петрович", "4510 123456 выдан ОВД Тверского района", Nothing, Nothing, Nothing},
+            New Object() {"Итого"})
+
+        Dim import As New ImportCreditor(_file, False, Guid.NewGuid(), 1, 1, True, False)
+        import.Import()
+        Dim deadline = Date.Now.AddSeconds(60)
+        Do Until File.Exists(import.LogReportFile) AndAlso File.ReadAllText(import.LogReportFile, Text.Encoding.Default).Contains("Импорт закончен.")
+            Assert.True(Date.Now < deadline, "the import did not finish")
+            Thread.Sleep(100)
+        Loop
+
+        Dim contacts = BO.ContactBO.GetAll("", Nothing).Contact.OrderBy(Function(c) c.lastname).ToList()
+        Assert.Equal({"Петров", "Сидорова"}, contacts.Select(Function(c) c.lastname).ToArray())
+        Assert.Equal({"Петр", "Анна"}, contacts.Select(Function(c) c.firstname).ToArray())
+        Assert.True(contacts.All(Function(c) c.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)))
+        Assert.Equal("123456", contacts(0).passport_number)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If File.Exists(_file) Then File.Delete(_file)
+        _database.Dispose()
+    End Sub
+End Class
