@@ -7,7 +7,6 @@ using System.Collections.Generic;
 
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.BO.Debtor;
 using OBVEVO.Domain.Converters.JsonConverters;
 using OBVEVO.Domain.ManagerProcedure;
 

@@ -7,7 +7,7 @@ using System.Linq;
 using System.Windows.Forms;
 using OBVEVO.Common;
 using OBVEVO.Common.CS;
-using OBVEVO.Common.Util;
+using static OBVEVO.Common.Util;
 using OBVEVO.Data;
 using GARTARO.Domain;
 

@@ -13,7 +13,7 @@ using GARTARO.Domain.DebtorDebt;
 using OBVEVO.WebForms.Interfaces;
 using GARTARO.Data.CS.DebitorDebt.Model;
 using OBVEVO.Common;
-using OBVEVO.Common.Util;
+using static OBVEVO.Common.Util;
 
 namespace GARTARO.Data.CS.DebitorDebt.Forms
 {

@@ -1,4 +1,3 @@
-using GARTARO.Data.CS.DebtorCreditors;
 using System;
 
 namespace GARTARO.Data.CS.DebtorWorkers.Models

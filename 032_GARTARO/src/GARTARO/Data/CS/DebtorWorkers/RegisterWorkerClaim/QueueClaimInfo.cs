@@ -1,7 +1,5 @@
 using System.Collections.Generic;
 using System.Windows.Forms;
-using GARTARO.Data.CS.Repayment;
-using GARTARO.Domain.Entities;
 using ManagerProcedureType = OBVEVO.Data.DBCommon.ManagerProcedureType;
 
 namespace GARTARO.Data.CS.DebtorWorkers.RegisterWorkerClaim

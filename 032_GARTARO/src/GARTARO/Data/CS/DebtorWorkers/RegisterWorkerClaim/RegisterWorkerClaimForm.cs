@@ -1,6 +1,5 @@
 using System;
 using System.Windows.Forms;
-using GARTARO.Domain.Entities;
 using ManagerProcedureType = OBVEVO.Data.DBCommon.ManagerProcedureType;
 
 namespace GARTARO.Data.CS.DebtorWorkers.RegisterWorkerClaim

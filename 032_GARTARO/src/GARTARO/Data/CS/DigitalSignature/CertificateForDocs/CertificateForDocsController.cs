@@ -1,7 +1,5 @@
 using System.Runtime;
 using System.Windows.Forms;
-using GARTARO.Data.CS.DigitalSignature.CertificateCrypt;
-using GARTARO.Data.CS.DigitalSignature.Spki;
 using DebtorAccounts;
 using OBVEVO.WebForms.Helpers;
 using Newtonsoft.Json;

@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.IO;
 using System.Windows.Forms;
-using GARTARO.Data.CS.DigitalSignature.CertificateCrypt;
 using OBVEVO.WebForms.Helpers;
 using GARTARO.WebView2Adapter;
 

@@ -1,5 +1,5 @@
 using OBVEVO.Data;
-using OBVEVO.Data.DBCommon;
+using static OBVEVO.Data.DBCommon;
 using System;
 using System.IO;
 

@@ -1,7 +1,7 @@
 using Newtonsoft.Json;
 using OBVEVO.Common;
 using OBVEVO.Data;
-using OBVEVO.Data.ContactDS;
+using static OBVEVO.Data.ContactDS;
 using System;
 
 namespace GARTARO.Data.CS.Documents.ExportExcel
