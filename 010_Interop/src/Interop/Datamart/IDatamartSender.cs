@@ -595,6 +595,14 @@ namespace Interop.Datamart
         ManagerAppRMRSOpened,
         // packet requests: the recipients' names filled from the lookup, the debtor's children chosen
         dmsNameOfPacketRequestReceiversIsFilledInLookup,
-        dmFamilyOfDebtorHaveChildList
+        dmFamilyOfDebtorHaveChildList,
+        // 032 GARTARO.Data.CS: the sections its forms and controllers send
+        ApiCheckDataRPCapture,
+        InfoAboutFADebtorPhysical_BKOrIP,
+        InfoAboutFADebtorPhysical_RIOrUD,
+        OnAcceptAPIDataRP,
+        OnAcceptSettingsDataRP,
+        SaveReportSettingManagerPatt,
+        SectionOwnerPageMp
     }
 }

@@ -136,7 +136,7 @@ namespace GARTARO.Data.CS.BackgroundTasks
             // and spaces in values cannot split the arguments.
             _process.StartInfo.Arguments = GetConfigurationArguments();
 
-            if (!Settings.Instance.ShowBackgroundTasksConsole)
+            if (!OBVEVO.Common.Settings.Instance.ShowBackgroundTasksConsole)
             {
                 _process.StartInfo.UseShellExecute = true; // С использованием оболочки Windows
                 _process.StartInfo.CreateNoWindow = true; // Не создавать окно

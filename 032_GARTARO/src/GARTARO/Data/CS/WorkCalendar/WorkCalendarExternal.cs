@@ -32,7 +32,7 @@ namespace GARTARO.Data.CS.WorkCalendar
         /// Calendar data and serialization state are created once per instance; the current year
         /// and date are fixed at construction.
         /// </summary>
-        private WorkCalendarManager _manager = new WorkCalendarManager(Settings.Instance.AConnectedFMRoot);
+        private WorkCalendarManager _manager = new WorkCalendarManager(OBVEVO.Common.Settings.Instance.AConnectedFMRoot);
         private WorkCalendarSerialization _workCalendarSerialization = new WorkCalendarSerialization { 
             CurrentYear = DateTime.Now.Year,
             CurrentDate = DateTime.Today

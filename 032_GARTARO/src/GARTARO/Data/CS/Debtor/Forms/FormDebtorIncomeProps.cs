@@ -1,11 +1,9 @@
 using GARTARO.Data.CS.Debtor.Model;
 using OBVEVO.Common;
-using OBVEVO.Domain.Contact;
 using OBVEVO.Domain.Search;
 using OBVEVO.WebForms;
 using OBVEVO.WebForms.Helpers;
 using OBVEVO.WebForms.Interfaces.BrowsersExternal.Debtors;
-using OBVEVO.WebForms.Interfaces.BrowsersExternal.Mimelio;
 using System;
 using System.Runtime.InteropServices;
 using System.Web.Script.Serialization;
@@ -149,7 +147,7 @@ namespace GARTARO.Data.CS.Debtor.Forms
 
             // The query placeholder is left in the URL for the page to substitute; the token and
             // product version are filled in here.
-            string url = Settings.Instance.ALinkAnalytics + $@"/rest/company?auth_token={token}&query=%QUERY&limit=20&offset=0&ver={Settings.Instance.PRODUCT_VERSION_FULL}&options[category]=&options[region]=&options[city]=&options[street]=&options[ogrn]=&options[inn]=&options[okpo]=&options[bik]=&options[kpp]=&options[court]=";
+            string url = OBVEVO.Common.Settings.Instance.ALinkAnalytics + $@"/rest/company?auth_token={token}&query=%QUERY&limit=20&offset=0&ver={OBVEVO.Common.Settings.Instance.PRODUCT_VERSION_FULL}&options[category]=&options[region]=&options[city]=&options[street]=&options[ogrn]=&options[inn]=&options[okpo]=&options[bik]=&options[kpp]=&options[court]=";
 
             // Support counts as active through the instant of the last support date, compared with
             // local time.
@@ -164,7 +162,7 @@ namespace GARTARO.Data.CS.Debtor.Forms
                     SearchUrl = url,
                     SupportIsActive = supportIsActive,
                     SearchAvailable = available,
-                    Version = Settings.Instance.PRODUCT_VERSION_FULL
+                    Version = OBVEVO.Common.Settings.Instance.PRODUCT_VERSION_FULL
                 });
         }
 

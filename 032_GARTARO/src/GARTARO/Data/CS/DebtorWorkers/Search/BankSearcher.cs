@@ -16,7 +16,7 @@ namespace GARTARO.Data.CS.DebtorWorkers.Search
     public class BankSearcher : BaseSearcher<string, Bank, BankResultArgs>
     {
         private BankBO _bankBO;
-        private Client _client = new Client(Settings.Instance.RbnkLink);
+        private Client _client = new Client(OBVEVO.Common.Settings.Instance.RbnkLink);
 
         public BankSearcher(IDbConnection connection)
         {

@@ -1,7 +1,7 @@
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Data.BO.Mail;
-using OBVEVO.Data.DBCommon;
+using static OBVEVO.Data.DBCommon;
 using System;
 using System.Collections.Generic;
 using System.IO;

@@ -45,7 +45,7 @@ namespace GARTARO.Data.CS.Managers.RPAuthData
 
         public void OpenAboutToken()
         {
-            Process.Start(Settings.Instance.RussianPostSendingLink + "specification#/authorization-token");
+            Process.Start(OBVEVO.Common.Settings.Instance.RussianPostSendingLink + "specification#/authorization-token");
         }
 
         public void OpenInstruction()
@@ -55,7 +55,7 @@ namespace GARTARO.Data.CS.Managers.RPAuthData
 
         public void OpenOtpravkaUrl()
         {
-            Process.Start(Settings.Instance.RussianPostLink);
+            Process.Start(OBVEVO.Common.Settings.Instance.RussianPostLink);
         }
 
         /// <summary>

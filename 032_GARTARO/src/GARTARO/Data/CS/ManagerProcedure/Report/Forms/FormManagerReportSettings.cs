@@ -22,63 +22,63 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Forms
 		{
 			// Each procedure tab has its own independent set of flags; the same section can be on
 			// for one procedure type and off for another.
-			this.cbNReport.Checked = Settings.Instance.ManReportNShowActionReportSection;
-			this.cbNMeetings.Checked = Settings.Instance.ManReportNShowCompleteMeetingsSection;
-			this.cbNCurrent.Checked = Settings.Instance.ManReportNShowCurrentClaimsSection;
-			this.cbNExprense.Checked = Settings.Instance.ManReportNShowExpenseSection;
-			this.cbNOther.Checked = Settings.Instance.ManReportNShowOtherDataSection;
-			this.cbNSubsidiary.Checked = Settings.Instance.ManReportNShowSubsidiarySection;
-			this.cbNMails.Checked = Settings.Instance.ManReportNShowMailsSection;
+			this.cbNReport.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowActionReportSection;
+			this.cbNMeetings.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowCompleteMeetingsSection;
+			this.cbNCurrent.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowCurrentClaimsSection;
+			this.cbNExprense.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowExpenseSection;
+			this.cbNOther.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowOtherDataSection;
+			this.cbNSubsidiary.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowSubsidiarySection;
+			this.cbNMails.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowMailsSection;
 
 			//КП отчет
-			this.cbKPReport.Checked = Settings.Instance.ManReportKPShowActionReportSection;
-			this.cbKPMeetings.Checked = Settings.Instance.ManReportKPShowCompleteMeetingsSection;
-			this.cbKPCurrent.Checked = Settings.Instance.ManReportKPShowCurrentClaimsSection;
-			this.cbKPOther.Checked = Settings.Instance.ManReportKPShowOtherDataSection;
-			this.cbKPMails.Checked = Settings.Instance.ManReportKPShowMailsSection;
-			this.cbKPExceptionsFromKM.Checked = Settings.Instance.ManReportKPShowExceptionsFromKMSection;
+			this.cbKPReport.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowActionReportSection;
+			this.cbKPMeetings.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowCompleteMeetingsSection;
+			this.cbKPCurrent.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowCurrentClaimsSection;
+			this.cbKPOther.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowOtherDataSection;
+			this.cbKPMails.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowMailsSection;
+			this.cbKPExceptionsFromKM.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowExceptionsFromKMSection;
 
-			this.cbRDMaritalStatusDebtor.Checked = Settings.Instance.ManReportRDShowMaritalStatusDebtor;
-			this.cbRDExpense.Checked = Settings.Instance.ManReportRDShowExpenseSection;
-			this.cbRDReport.Checked = Settings.Instance.ManReportRDShowActionReportSection;
-			this.cbRDMeetins.Checked = Settings.Instance.ManReportRDShowCompleteMeetingsSection;
-			this.cbRDMails.Checked = Settings.Instance.ManReportRDShowMailsSection;
-			this.cbRDOther.Checked = Settings.Instance.ManReportRDShowOtherDataSection;
+			this.cbRDMaritalStatusDebtor.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowMaritalStatusDebtor;
+			this.cbRDExpense.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowExpenseSection;
+			this.cbRDReport.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowActionReportSection;
+			this.cbRDMeetins.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowCompleteMeetingsSection;
+			this.cbRDMails.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowMailsSection;
+			this.cbRDOther.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowOtherDataSection;
 
-			this.cbRIProcedureDuration.Checked = Settings.Instance.ManReportRIShowProcedureDuration;
-			this.cbRIMaritalStatusDebtor.Checked = Settings.Instance.ManReportRIShowMaritalStatusDebtor;
-			this.cbRIDebtorBankCards.Checked = Settings.Instance.ManReportRIShowDebtorBankCards;
-			this.cbRIReceiptToMainAccount.Checked = Settings.Instance.ManReportRIShowReceiptsToMainAccount;
-			this.cbRICashReceipt.Checked = Settings.Instance.ManReportRIShowCashReceipts;
-			this.cbRILivingWage.Checked = Settings.Instance.ManReportRIShowLivingWageSection;
-			this.cbRICostsOfProcedure.Checked = Settings.Instance.ManReportRIShowCostsOfProcedure;
-			this.cbRIReport.Checked = Settings.Instance.ManReportRIShowActionReportSection;
-			this.cbRIMeetings.Checked = Settings.Instance.ManReportRIShowCompleteMeetingsSection;
-			this.cbRIMails.Checked = Settings.Instance.ManReportRIShowMailsSection;
-			this.cbRIOther.Checked = Settings.Instance.ManReportRIShowOtherDataSection;
+			this.cbRIProcedureDuration.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowProcedureDuration;
+			this.cbRIMaritalStatusDebtor.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowMaritalStatusDebtor;
+			this.cbRIDebtorBankCards.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowDebtorBankCards;
+			this.cbRIReceiptToMainAccount.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowReceiptsToMainAccount;
+			this.cbRICashReceipt.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowCashReceipts;
+			this.cbRILivingWage.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowLivingWageSection;
+			this.cbRICostsOfProcedure.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowCostsOfProcedure;
+			this.cbRIReport.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowActionReportSection;
+			this.cbRIMeetings.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowCompleteMeetingsSection;
+			this.cbRIMails.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowMailsSection;
+			this.cbRIOther.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowOtherDataSection;
 
-			this.cbUDProcedureDuration.Checked = Settings.Instance.ManReportUDShowProcedureDuration;
-			this.cbUDMaritalStatusDebtor.Checked = Settings.Instance.ManReportUDShowMaritalStatusDebtor;
-			this.cbUDDebtorBankCards.Checked = Settings.Instance.ManReportUDShowDebtorBankCards;
-			this.cbUDReceiptToMainAccount.Checked = Settings.Instance.ManReportUDShowReceiptsToMainAccount;
-			this.cbUDCashReceipt.Checked = Settings.Instance.ManReportUDShowCashReceipts;
-			this.cbUDLivingWage.Checked = Settings.Instance.ManReportUDShowLivingWageSection;
-			this.cbUDCostsOfProcedure.Checked = Settings.Instance.ManReportUDShowCostsOfProcedure;
-			this.cbUDReport.Checked = Settings.Instance.ManReportUDShowActionReportSection;
-			this.cbUDMeetings.Checked = Settings.Instance.ManReportUDShowCompleteMeetingsSection;
-			this.cbUDMails.Checked = Settings.Instance.ManReportUDShowMailsSection;
-			this.cbUDOther.Checked = Settings.Instance.ManReportUDShowOtherDataSection;
+			this.cbUDProcedureDuration.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowProcedureDuration;
+			this.cbUDMaritalStatusDebtor.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowMaritalStatusDebtor;
+			this.cbUDDebtorBankCards.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowDebtorBankCards;
+			this.cbUDReceiptToMainAccount.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowReceiptsToMainAccount;
+			this.cbUDCashReceipt.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowCashReceipts;
+			this.cbUDLivingWage.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowLivingWageSection;
+			this.cbUDCostsOfProcedure.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowCostsOfProcedure;
+			this.cbUDReport.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowActionReportSection;
+			this.cbUDMeetings.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowCompleteMeetingsSection;
+			this.cbUDMails.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowMailsSection;
+			this.cbUDOther.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowOtherDataSection;
 
-			this.cbODReport.Checked = Settings.Instance.ManReportODShowActionReportSection;
-			this.cbODMeetings.Checked = Settings.Instance.ManReportODShowCompleteMeetingsSection;
-			this.cbODCurrent.Checked = Settings.Instance.ManReportODShowCurrentClaimsSection;
-			this.cbODOther.Checked = Settings.Instance.ManReportODShowOtherDataSection;
-			this.cbODMails.Checked = Settings.Instance.ManReportODShowMailsSection;
-			this.cbODExceptionsFromKM.Checked = Settings.Instance.ManReportODShowExceptionsFromKMSection;
+			this.cbODReport.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowActionReportSection;
+			this.cbODMeetings.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowCompleteMeetingsSection;
+			this.cbODCurrent.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowCurrentClaimsSection;
+			this.cbODOther.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowOtherDataSection;
+			this.cbODMails.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowMailsSection;
+			this.cbODExceptionsFromKM.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowExceptionsFromKMSection;
 
 			// This tab has a single option, and it uses a setting outside the ManReport naming
 			// pattern.
-			this.cbVUExtended.Checked = Settings.Instance.AdvancedVU;
+			this.cbVUExtended.Checked = OBVEVO.Common.Settings.Instance.AdvancedVU;
 
 			// Icons are set after the checkboxes so that a failure while loading images cannot
 			// leave any checkbox unset.
@@ -120,61 +120,61 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Forms
 		/// </summary>
 		private void btnOK_Click(object sender, EventArgs e)
 		{
-			Settings.Instance.ManReportNShowActionReportSection = this.cbNReport.Checked;
-			Settings.Instance.ManReportNShowCompleteMeetingsSection = this.cbNMeetings.Checked;
-			Settings.Instance.ManReportNShowCurrentClaimsSection = this.cbNCurrent.Checked;
-			Settings.Instance.ManReportNShowExpenseSection = this.cbNExprense.Checked;
-			Settings.Instance.ManReportNShowOtherDataSection = this.cbNOther.Checked;
-			Settings.Instance.ManReportNShowSubsidiarySection = this.cbNSubsidiary.Checked;
-			Settings.Instance.ManReportNShowMailsSection = this.cbNMails.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportNShowActionReportSection = this.cbNReport.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportNShowCompleteMeetingsSection = this.cbNMeetings.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportNShowCurrentClaimsSection = this.cbNCurrent.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportNShowExpenseSection = this.cbNExprense.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportNShowOtherDataSection = this.cbNOther.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportNShowSubsidiarySection = this.cbNSubsidiary.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportNShowMailsSection = this.cbNMails.Checked;
 
 			//КП отчет
-			Settings.Instance.ManReportKPShowActionReportSection = this.cbKPReport.Checked;
-			Settings.Instance.ManReportKPShowCompleteMeetingsSection = this.cbKPMeetings.Checked;
-			Settings.Instance.ManReportKPShowCurrentClaimsSection = this.cbKPCurrent.Checked;
-			Settings.Instance.ManReportKPShowOtherDataSection = this.cbKPOther.Checked;
-			Settings.Instance.ManReportKPShowMailsSection = this.cbKPMails.Checked;
-			Settings.Instance.ManReportKPShowExceptionsFromKMSection = this.cbKPExceptionsFromKM.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportKPShowActionReportSection = this.cbKPReport.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportKPShowCompleteMeetingsSection = this.cbKPMeetings.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportKPShowCurrentClaimsSection = this.cbKPCurrent.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportKPShowOtherDataSection = this.cbKPOther.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportKPShowMailsSection = this.cbKPMails.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportKPShowExceptionsFromKMSection = this.cbKPExceptionsFromKM.Checked;
 
-			Settings.Instance.ManReportRDShowMaritalStatusDebtor = this.cbRDMaritalStatusDebtor.Checked;
-			Settings.Instance.ManReportRDShowExpenseSection = this.cbRDExpense.Checked;
-			Settings.Instance.ManReportRDShowActionReportSection = this.cbRDReport.Checked;
-			Settings.Instance.ManReportRDShowCompleteMeetingsSection = this.cbRDMeetins.Checked;
-			Settings.Instance.ManReportRDShowMailsSection = this.cbRDMails.Checked;
-			Settings.Instance.ManReportRDShowOtherDataSection = this.cbRDOther.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRDShowMaritalStatusDebtor = this.cbRDMaritalStatusDebtor.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRDShowExpenseSection = this.cbRDExpense.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRDShowActionReportSection = this.cbRDReport.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRDShowCompleteMeetingsSection = this.cbRDMeetins.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRDShowMailsSection = this.cbRDMails.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRDShowOtherDataSection = this.cbRDOther.Checked;
 
-			Settings.Instance.ManReportRIShowProcedureDuration = this.cbRIProcedureDuration.Checked;
-			Settings.Instance.ManReportRIShowMaritalStatusDebtor = this.cbRIMaritalStatusDebtor.Checked;
-			Settings.Instance.ManReportRIShowDebtorBankCards = this.cbRIDebtorBankCards.Checked;
-			Settings.Instance.ManReportRIShowReceiptsToMainAccount = this.cbRIReceiptToMainAccount.Checked;
-			Settings.Instance.ManReportRIShowCashReceipts = this.cbRICashReceipt.Checked;
-			Settings.Instance.ManReportRIShowLivingWageSection = this.cbRILivingWage.Checked;
-			Settings.Instance.ManReportRIShowCostsOfProcedure = this.cbRICostsOfProcedure.Checked;
-			Settings.Instance.ManReportRIShowActionReportSection = this.cbRIReport.Checked;
-			Settings.Instance.ManReportRIShowCompleteMeetingsSection = this.cbRIMeetings.Checked;
-			Settings.Instance.ManReportRIShowMailsSection = this.cbRIMails.Checked;
-			Settings.Instance.ManReportRIShowOtherDataSection = this.cbRIOther.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowProcedureDuration = this.cbRIProcedureDuration.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowMaritalStatusDebtor = this.cbRIMaritalStatusDebtor.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowDebtorBankCards = this.cbRIDebtorBankCards.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowReceiptsToMainAccount = this.cbRIReceiptToMainAccount.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowCashReceipts = this.cbRICashReceipt.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowLivingWageSection = this.cbRILivingWage.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowCostsOfProcedure = this.cbRICostsOfProcedure.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowActionReportSection = this.cbRIReport.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowCompleteMeetingsSection = this.cbRIMeetings.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowMailsSection = this.cbRIMails.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportRIShowOtherDataSection = this.cbRIOther.Checked;
 
-			Settings.Instance.ManReportUDShowProcedureDuration = this.cbUDProcedureDuration.Checked;
-			Settings.Instance.ManReportUDShowMaritalStatusDebtor = this.cbUDMaritalStatusDebtor.Checked;
-			Settings.Instance.ManReportUDShowDebtorBankCards = this.cbUDDebtorBankCards.Checked;
-			Settings.Instance.ManReportUDShowReceiptsToMainAccount = this.cbUDReceiptToMainAccount.Checked;
-			Settings.Instance.ManReportUDShowCashReceipts = this.cbUDCashReceipt.Checked;
-			Settings.Instance.ManReportUDShowLivingWageSection = this.cbUDLivingWage.Checked;
-			Settings.Instance.ManReportUDShowCostsOfProcedure = this.cbUDCostsOfProcedure.Checked;
-			Settings.Instance.ManReportUDShowActionReportSection = this.cbUDReport.Checked;
-			Settings.Instance.ManReportUDShowCompleteMeetingsSection = this.cbUDMeetings.Checked;
-			Settings.Instance.ManReportUDShowMailsSection = this.cbUDMails.Checked;
-			Settings.Instance.ManReportUDShowOtherDataSection = this.cbUDOther.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowProcedureDuration = this.cbUDProcedureDuration.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowMaritalStatusDebtor = this.cbUDMaritalStatusDebtor.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowDebtorBankCards = this.cbUDDebtorBankCards.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowReceiptsToMainAccount = this.cbUDReceiptToMainAccount.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowCashReceipts = this.cbUDCashReceipt.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowLivingWageSection = this.cbUDLivingWage.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowCostsOfProcedure = this.cbUDCostsOfProcedure.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowActionReportSection = this.cbUDReport.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowCompleteMeetingsSection = this.cbUDMeetings.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowMailsSection = this.cbUDMails.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportUDShowOtherDataSection = this.cbUDOther.Checked;
 
-			Settings.Instance.ManReportODShowActionReportSection = this.cbODReport.Checked;
-			Settings.Instance.ManReportODShowCompleteMeetingsSection = this.cbODMeetings.Checked;
-			Settings.Instance.ManReportODShowCurrentClaimsSection = this.cbODCurrent.Checked;
-			Settings.Instance.ManReportODShowOtherDataSection = this.cbODOther.Checked;
-			Settings.Instance.ManReportODShowMailsSection = this.cbODMails.Checked;
-			Settings.Instance.ManReportODShowExceptionsFromKMSection = this.cbODExceptionsFromKM.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportODShowActionReportSection = this.cbODReport.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportODShowCompleteMeetingsSection = this.cbODMeetings.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportODShowCurrentClaimsSection = this.cbODCurrent.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportODShowOtherDataSection = this.cbODOther.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportODShowMailsSection = this.cbODMails.Checked;
+			OBVEVO.Common.Settings.Instance.ManReportODShowExceptionsFromKMSection = this.cbODExceptionsFromKM.Checked;
 
-			Settings.Instance.AdvancedVU = this.cbVUExtended.Checked;
+			OBVEVO.Common.Settings.Instance.AdvancedVU = this.cbVUExtended.Checked;
 
 			// The usage statistic is sent on every OK, whether or not any option changed, and only
 			// after all settings are assigned. The button's DialogResult closes the form once this
