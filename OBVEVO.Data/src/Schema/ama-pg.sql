@@ -1864,3 +1864,6 @@ CREATE FUNCTION iif(condition boolean, if_true anyelement, if_false anyelement) 
 -- A worker's SNILS (032's WorkerDAO writes it beside WorkerBO's rows).
 ALTER TABLE Worker ADD COLUMN snils text;
 
+
+-- 032 GARTARO.Data.CS: the draft debtor of a procedure registration (RegisterTempDAO.CreateTempDebtor)
+ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_type integer;
