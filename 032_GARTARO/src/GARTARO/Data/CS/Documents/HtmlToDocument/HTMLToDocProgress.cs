@@ -7,8 +7,6 @@ using System.IO;
 using GARTARO.Common;
 using log4net;
 using GARTARO.Data.CS.Documents.HtmlToDocument.Interface;
-using OBVEVO.WebForms.Wpf;
-using OBVEVO.WebForms.Dialogs;
 using OBVEVO.WebForms.Helpers;
 
 namespace GARTARO.Data.CS.Documents.HtmlToDocument

@@ -1,9 +1,9 @@
 using GARTARO.Data.CS.Documents.HtmlToDocument.Interface;
 using Newtonsoft.Json;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.DeptorDS;
-using OBVEVO.Data.ManagerDS;
-using OBVEVO.Data.ManagerProcedureDS;
+using static OBVEVO.Data.DeptorDS;
+using static OBVEVO.Data.ManagerDS;
+using static OBVEVO.Data.ManagerProcedureDS;
 using System;
 using System.Collections.Generic;
 using System.Linq;
