@@ -8,7 +8,6 @@ using System.Linq;
 using GARTARO.Subsidiary.Data.BO;
 using GARTARO.Subsidiary.Data;
 using System.Web.Script.Serialization;
-using GARTARO.Subsidiary.Data.Common.Enums;
 
 namespace BankStatementImport
 {

@@ -2,7 +2,7 @@ using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.ManagerProcedureDS;
+using static OBVEVO.Data.ManagerProcedureDS;
 
 namespace App.Procedures
 {

@@ -279,10 +279,10 @@ namespace App.Reporting.Meetings {
 				sorting.Add("D.name " + mapFunct(filter.SortProcedureName));
 			if(filter.SortProcedureStartDate != SortDirection.None)
 				sorting.Add("MP.procedure_start " + mapFunct(filter.SortProcedureStartDate));
-			if(filter.SortGartaroProcedureCloseDate != SortDirection.None)
-				sorting.Add("MP.gartaro_procedure_close_date " + mapFunct(filter.SortGartaroProcedureCloseDate));
-			if(filter.SortGartaroProcedureSwitchDate != SortDirection.None)
-				sorting.Add("MP.gartaro_procedure_switch_date " + mapFunct(filter.SortGartaroProcedureSwitchDate));
+			if(filter.SortAmaProcedureCloseDate != SortDirection.None)
+				sorting.Add("MP.gartaro_procedure_close_date " + mapFunct(filter.SortAmaProcedureCloseDate));
+			if(filter.SortAmaProcedureSwitchDate != SortDirection.None)
+				sorting.Add("MP.gartaro_procedure_switch_date " + mapFunct(filter.SortAmaProcedureSwitchDate));
 			return sorting;
 		}
 
@@ -328,7 +328,7 @@ namespace App.Reporting.Meetings {
 				item.ProcedureStart = Common.ReadOrDefault<DateTime>(reader, "procedure_start").ToString(dateFormat);
 				var date0 = Common.ReadOrDefault<DateTime?>(reader, "gartaro_procedure_close_date");
 				// A NULL close date gives a null string, not an empty one.
-				item.ProcedureGartaroClose = date0?.ToString(dateFormat);
+				item.ProcedureAmaClose = date0?.ToString(dateFormat);
 				var date1 = Common.ReadOrDefault<DateTime?>(reader, "gartaro_procedure_switch_date");
 				item.ProcedureLastSwitchDate = date1?.ToString(dateFormat);
 				item.ProcedureName = Common.ReadOrDefault<string>(reader, "name");

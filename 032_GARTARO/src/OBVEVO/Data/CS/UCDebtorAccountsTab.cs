@@ -532,7 +532,7 @@ namespace OBVEVO.Data.CS
                             IDebtorAccountBridge debtorAccountBridge = TabBridge.GetDebtorAccountBridge();
                             string licenseToken = TabBridge.GetLicenseToken();
                             DateTime maxSupportDate = TabBridge.GetMaxSupportDate();
-                            Guid currentUserId = TabBridge.GetCurrentGartaroUserId();
+                            Guid currentUserId = TabBridge.GetCurrentAmaUserId();
                             accepted = DebtorAccountValidationHelper.ShowInvalidAccountDataForm(groupedByValidationAccounts, licenseToken, maxSupportDate, debtorAccountBridge, DebtorAccountDS, ManprocId, DebtorId, currentUserId, ParentForm);
                         }
                         else
