@@ -1,7 +1,7 @@
 using System;
 using System.Text;
 using GARTARO.Data.CS;
-using GARTARO.Data.CS.BuildingDeveloper.Dataset;
+using OBVEVO.Data;
 using System.Data;
 
 namespace BuildingData

@@ -3,12 +3,11 @@ using System.Linq;
 using log4net;
 using Newtonsoft.Json;
 using OBVEVO.Data;
-using OBVEVO.Data.DataSources;
 using OBVEVO.Domain.PersonalProperty;
 using OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using GARTARO.PersonalProperty.Core;
-using OBVEVO.Data.ManagerProcedureDS;
+using static OBVEVO.Data.ManagerProcedureDS;
 using App.Contacts;
 using BankStatementImport;
 
