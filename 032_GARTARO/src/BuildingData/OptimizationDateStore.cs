@@ -66,7 +66,7 @@ namespace BuildingData
 
                     // The date lives in a key/value row; this key must match the one used by
                     // ParameterExists, InsertOptimizationDate and UpdateOptimizationDate.
-                    Common.AddParameter(cmd, "@key", DbType.String, "OPTIMIZATIONDATE");
+                    Common.AddTypedParameter(cmd, "@key", DbType.String, "OPTIMIZATIONDATE");
 
                     var value = cmd.ExecuteScalar();
                     // A DB-null value means no date was stored, so null is returned instead of an
@@ -161,7 +161,7 @@ namespace BuildingData
                     // command without it while a transaction is pending on the connection.
                     cmd.Transaction = tran;
 
-                    Common.AddParameter(cmd, "@key", DbType.String, "OPTIMIZATIONDATE");
+                    Common.AddTypedParameter(cmd, "@key", DbType.String, "OPTIMIZATIONDATE");
 
                     var value = cmd.ExecuteScalar();
 
@@ -205,10 +205,10 @@ namespace BuildingData
                     cmd.CommandText = sCmd.ToString();
                     cmd.Transaction = tran;
 
-                    Common.AddParameter(cmd, "@key", DbType.String, "OPTIMIZATIONDATE");
+                    Common.AddTypedParameter(cmd, "@key", DbType.String, "OPTIMIZATIONDATE");
                     // Stored as text in the dd.MM.yyyy HH:mm:ss layout that GetOptimizationDate
                     // parses first.
-                    Common.AddParameter(cmd, "@value", DbType.String, optimizationDate.ToString("dd.MM.yyyy HH:mm:ss"));
+                    Common.AddTypedParameter(cmd, "@value", DbType.String, optimizationDate.ToString("dd.MM.yyyy HH:mm:ss"));
 
                     cmd.ExecuteNonQuery();
                 }
@@ -250,8 +250,8 @@ namespace BuildingData
 
                     // OleDb binds parameters by position, not by name, so @value must be added
                     // before @key to match their order in SET and WHERE.
-                    Common.AddParameter(cmd, "@value", DbType.String, optimizationDate.ToString("dd.MM.yyyy HH:mm:ss"));
-                    Common.AddParameter(cmd, "@key", DbType.String, "OPTIMIZATIONDATE");
+                    Common.AddTypedParameter(cmd, "@value", DbType.String, optimizationDate.ToString("dd.MM.yyyy HH:mm:ss"));
+                    Common.AddTypedParameter(cmd, "@key", DbType.String, "OPTIMIZATIONDATE");
 
                     cmd.ExecuteNonQuery();
                 }
@@ -323,7 +323,7 @@ namespace BuildingData
             {
                 cmd.CommandText = cmdText;
 
-                Common.AddParameter(cmd, "@manproc_id", DbType.Guid, manprocId);
+                Common.AddTypedParameter(cmd, "@manproc_id", DbType.Guid, manprocId);
 
                 using (IDataReader dr = cmd.ExecuteReader())
                 {

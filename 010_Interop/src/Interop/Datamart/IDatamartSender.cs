@@ -603,6 +603,7 @@ namespace Interop.Datamart
         OnAcceptAPIDataRP,
         OnAcceptSettingsDataRP,
         SaveReportSettingManagerPatt,
-        SectionOwnerPageMp
+        SectionOwnerPageMp,
+        Предложение_ВУ
     }
 }

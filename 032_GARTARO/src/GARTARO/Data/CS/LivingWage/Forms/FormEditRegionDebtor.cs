@@ -1,15 +1,11 @@
 using GARTARO.Data.CS.LivingWage.Model;
-using GARTARO.Domain.FileStorage;
-using Efrsb.BankruptcyRegistration;
 using Newtonsoft.Json;
 using OBVEVO.Analytics;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.Dictionaries;
 using OBVEVO.WebForms;
 using OBVEVO.WebForms.Helpers;
 using OBVEVO.WebForms.Interfaces;
-using OBVEVO.WebForms.Service;
 using System;
 using System.Drawing;
 using System.Web.Script.Serialization;

@@ -80,7 +80,7 @@ namespace GARTARO.Data.CS.Maintenance.Forms
                 {
                     var query = JsonConvert.DeserializeObject<DeleteProcedureViewQuery>(procedureQueryJson);
                     var filter = ConverterFilter(query);
-                    var querPr = _bo.GetDeletingProcedures(filter);
+                    var querPr = _bo.GetProceduresForDelete(filter);
                     foreach (var pr in querPr.Data)
                     {
                         if (!_deletingProceduresTmp.ContainsKey(pr.ManProcId))
