@@ -5,7 +5,7 @@ namespace GARTARO.Data.CS.LivingWage.Data
 {
     /// <summary>
     /// The debtors still lacking a living-wage repayment, page by page, for the mass repayment window;
-    /// MassiveLivingWageRepaymentDAO.Create picks the database's implementation.
+    /// MassiveLivingWageRepaymentDAOFactory.Create picks the database's implementation.
     /// </summary>
     public interface IMassiveLivingWageRepaymentDAO
     {

@@ -1,0 +1,47 @@
+using System;
+using GARTARO.Data.CS.LivingWage.Data;
+using Xunit;
+
+/// <summary>
+/// The mass living-wage repayment window lists the debtors who receive the living wage and have no
+/// living-wage payment in the chosen month yet.
+/// </summary>
+public class LivingWageRepaymentTests : IClassFixture<SchemaDatabase>
+{
+    readonly SchemaDatabase _db;
+
+    public LivingWageRepaymentTests(SchemaDatabase db) { _db = db; }
+
+    Guid Debtor(string fullname, Guid manager)
+    {
+        Guid debtor = Guid.NewGuid(), manproc = Guid.NewGuid();
+        _db.Insert("Deptor", ("deptor_id", debtor), ("fullname", fullname), ("category", "Физическое лицо"),
+            ("is_receive_living_wage", true));
+        _db.Insert("ManagerProcedure", ("manproc_id", manproc), ("manager_id", manager), ("deptor_id", debtor), ("closed", false),
+            ("procedure_id", new Guid("0000000A-0000-0000-0000-000000000000")), ("procedure_finish", new DateTime(2025, 12, 31)));
+        _db.Insert("Account", ("account_id", debtor), ("manproc_id", manproc));
+        return debtor;
+    }
+
+    [Fact]
+    public void Debtors_already_paid_in_the_month_are_not_listed()
+    {
+        var manager = Guid.NewGuid();
+        var unpaid = Debtor("Иванов Иван Иванович", manager);
+        var paid = Debtor("Петров Пётр Петрович", manager);
+        _db.Insert("AccountTransaction", ("transaction_id", Guid.NewGuid()), ("account_id", paid),
+            ("category", "Выплата прожиточного минимума"), ("payment_date", new DateTime(2025, 3, 10)));
+        DateTime start = new DateTime(2025, 3, 1), end = new DateTime(2025, 3, 31);
+
+        using (var conn = _db.Open())
+        {
+            var dao = MassiveLivingWageRepaymentDAOFactory.Create(conn);
+            var page = dao.GetDebtorsWithoutLivingWageRepayments(10, 1, null, manager, start, end);
+
+            Assert.Single(page.Deptor);
+            Assert.Equal(unpaid, page.Deptor[0].deptor_id);
+            Assert.Equal(1, dao.GetResultCount(null, manager, start, end));
+            Assert.Equal(0, dao.GetResultCount("Петров", manager, start, end));
+        }
+    }
+}
