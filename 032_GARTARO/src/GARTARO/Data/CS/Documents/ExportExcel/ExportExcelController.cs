@@ -108,7 +108,7 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
                 SetProgress("Открываем документ", 100);
                 Process.Start(res);
 
-                ProcArgs.State = OBVEVO.Common.CS.Sys.State.Completed;
+                ProcArgs.State = OBVEVO.Common.CS.Sys.State.EndProcess;
             }
             catch (System.Runtime.InteropServices.COMException ex)
             {
@@ -118,7 +118,7 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
                 {
                     log.Error("Произошла ошибка при генерации Excel из-за отсутствия лицензионного ключа в Microsoft Excel.", ex);
                     OBVEVO.Common.Alert.Info(owner, "Произошла ошибка при генерации Excel из-за отсутствия лицензионного ключа в Microsoft Excel.");
-                    ProcArgs.State = OBVEVO.Common.CS.Sys.State.Error;
+                    ProcArgs.State = OBVEVO.Common.CS.Sys.State.ErrorProcess;
                 }
                 else
                 {
@@ -132,7 +132,7 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
             {
                 log.Error("Произошла ошибка при генерации Excel", ex);
                 OBVEVO.Common.Alert.Error("Произошла ошибка при генерации Excel", ex);
-                ProcArgs.State = OBVEVO.Common.CS.Sys.State.Error;
+                ProcArgs.State = OBVEVO.Common.CS.Sys.State.ErrorProcess;
             }
             finally
             {
@@ -226,7 +226,7 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
             {
                 log.Error("Произошла ошибка при экспорте делопроизводства в Excel", ex);
                 OBVEVO.Common.Alert.Error("Произошла ошибка при экспорте делопроизводства в Excel", ex);
-                ProcArgs.State = OBVEVO.Common.CS.Sys.State.Error;
+                ProcArgs.State = OBVEVO.Common.CS.Sys.State.ErrorProcess;
             }
         }
 
@@ -238,7 +238,7 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
             thread.IsBackground = true;
             // State is set before the thread starts, so an observer never sees the old state once
             // the process has been launched.
-            ProcArgs.State = OBVEVO.Common.CS.Sys.State.Running;
+            ProcArgs.State = OBVEVO.Common.CS.Sys.State.StartProcess;
             ProcArgs.Count = 100;
             thread.Start();
         }
