@@ -5,6 +5,7 @@ using GARTARO.Data.CS.UserActionLog.Forms;
 using GARTARO.Data.CS.UserActionLog.Models;
 using OBVEVO.Common;
 using OBVEVO.Data;
+using OBVEVO.Data.BO;
 using static OBVEVO.Data.LogsDS;
 using System;
 using System.Collections.Generic;
