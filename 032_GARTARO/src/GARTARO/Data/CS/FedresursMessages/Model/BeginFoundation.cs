@@ -1,5 +1,5 @@
 using Newtonsoft.Json;
-using OBVEVO.Data.DBCommon;
+using OBVEVO.Domain.ManagerProcedure;
 namespace GARTARO.Data.CS.FedresursMessages.Model
 {
     /// <summary>
