@@ -3,7 +3,7 @@ using System.Windows.Forms;
 using System.Drawing;
 using OBVEVO.Common;
 using OBVEVO.Common.CS;
-using OBVEVO.Common.Util;
+using static OBVEVO.Common.Util;
 using GARTARO.Domain.DebtorDebt;
 using Newtonsoft.Json;
 using OBVEVO.Data;

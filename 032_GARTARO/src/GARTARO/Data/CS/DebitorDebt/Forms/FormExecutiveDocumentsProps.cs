@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Forms;
 using OBVEVO.Common.CS;
-using OBVEVO.Common.Util;
+using static OBVEVO.Common.Util;
 using OBVEVO.Data;
 using GARTARO.Data.CS.DebitorDebt.Model;
 using GARTARO.Domain.DebtorDebt;
