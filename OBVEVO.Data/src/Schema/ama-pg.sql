@@ -1871,3 +1871,5 @@ CREATE TABLE FilterStorage (
     user_id uuid PRIMARY KEY,
     filters bytea
 );
+-- 032 GARTARO.Data.CS: the draft debtor of a procedure registration (RegisterTempDAO.CreateTempDebtor)
+ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_type integer;
