@@ -1867,3 +1867,5 @@ ALTER TABLE Worker ADD COLUMN snils text;
 
 -- 032 GARTARO.Data.CS: the draft debtor of a procedure registration (RegisterTempDAO.CreateTempDebtor)
 ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_type integer;
+-- The date the program closed a procedure (032's deleted-procedures list beside gartaro_procedure_switch_date)
+ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS gartaro_procedure_close_date timestamp;
