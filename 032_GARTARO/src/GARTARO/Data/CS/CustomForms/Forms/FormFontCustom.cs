@@ -29,7 +29,7 @@ namespace GARTARO.Data.CS.CustomForms.Forms
 		{
 			// Falls back to Arial10 when nothing is selected, for example before the items are
 			// loaded.
-			get { return (cmbFont.SelectedItem as FontTypeItem)?.FontType ?? CustomeFontType.Arial10; }
+			get { return (cmbFont.SelectedItem as FontTypeItem)?.FontType ?? CustomeFontType.Arial; }
 		}
 
 		public byte GetSize
@@ -68,7 +68,7 @@ namespace GARTARO.Data.CS.CustomForms.Forms
 		{
 			// The reset link appears only when the choice differs from the default, Arial10 at
 			// size 10.
-			linkDefault.Visible = this.GetFontType != CustomeFontType.Arial10 || GetSize != 10;
+			linkDefault.Visible = this.GetFontType != CustomeFontType.Arial || GetSize != 10;
 		}
 
 		private void InitControls()
@@ -124,7 +124,7 @@ namespace GARTARO.Data.CS.CustomForms.Forms
 		{
 			// Reselecting fires the change handlers, which update FontInfo, the preview and the
 			// link.
-			SetFontInfo(CustomeFontType.Arial10, 10);
+			SetFontInfo(CustomeFontType.Arial, 10);
 		}
 
 		/// <summary>
