@@ -19,7 +19,7 @@ namespace GARTARO.Data.CS.DebtorWorkers.Search
         /// Captured on the constructing thread, so the search should be created on the UI thread
         /// that owns the target collection.
         /// </summary>
-        private Dispatcher _dispatcher = Dispatcher.CurrentDispatcher;
+        private Dispatcher _dispatcher = System.Windows.Threading.Dispatcher.CurrentDispatcher;
         
         public BankSearch(IEnumerable<ISearcher> searchers, ICollection<object> collection, Dispatcher dispatcher = null) : base(searchers)
         {
