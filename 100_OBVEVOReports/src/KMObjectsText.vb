@@ -9,7 +9,7 @@ Imports System.Text
 ''' Writes the estate-asset lists as HTML fragments (div headings and ul lists) into a
 ''' TextWriter.
 ''' </summary>
-Public Class KMObjectsText
+Partial Public Class KMObjectsText
 
     Private Shared log As log4net.ILog = log4net.LogManager.GetLogger(GetType(KMObjectsText))
 
@@ -84,7 +84,7 @@ Public Class KMObjectsText
                     If bankInfoDict.ContainsKey(row.bank) Then
                         bankInfo = bankInfoDict(row.bank)
                     Else
-                        Dim bankAccDS As DeptorAccountDS = BO.DeptorAccountBO.GetById(row.bank, Nothing)
+                        Dim bankAccDS As DeptorAccountDS = Data.BO.DeptorAccountBO.GetById(row.bank, Nothing)
                         If bankAccDS.DeptorAccount.Count > 0 Then
                             bankInfo = New BankInfo()
                             Dim deptorAccountRow As DeptorAccountDS.DeptorAccountRow = bankAccDS.DeptorAccount(0)

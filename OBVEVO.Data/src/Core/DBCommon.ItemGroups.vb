@@ -77,6 +77,26 @@ Partial Module DBCommon
         mcPretensions = 30
         <CodeAndDescription("mcTransactionsCourt", "Сделки, оспариваемые в суде"), EnumGuid("{00000020-0000-0000-0000-000000000000}")>
         mcTransactionsCourt = 31
+        ''' <summary>
+        ''' The groups the estate texts of the reports (100 KMObjectsText) pick their wording by; no
+        ''' system row stands for them in the schema. 32 is skipped: its id is mcTransactionsCourt's.
+        ''' </summary>
+        Pledge = 33
+        TransportRetraining = 34
+        OfficeEquipmentRetraining = 35
+        TechEquipmentRetraining = 36
+        Livestock = 37
+        Vehicles = 38
+        Stocks = 39
+        StocksOther = 40
+        RealEstateIncome = 41
+        RealEstateWealth = 42
+        RealEstatePledge = 43
+        TechEquipment = 44
+        Standing = 45
+        OfficeEquipment = 46
+        Transport_retraining = 47
+        BankDepositeAccounts = 48
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
