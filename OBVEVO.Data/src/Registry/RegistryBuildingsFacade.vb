@@ -1,10 +1,10 @@
 ''' <summary>
 ''' The registry of the claims for premises (buildings) of a procedure as of a date, for one
 ''' creditor's extract or for all creditors (Guid.Empty). Its callers (100's registry of claims for
-''' premises, 140's building history) create it with these; its building rows wait for the
-''' building registry data the data layer does not hold yet.
+''' premises, 140's building history) create it with these; its building rows are in
+''' RegistryBuildingsFacade.Rows.vb.
 ''' </summary>
-Public Class RegistryBuildingsFacade
+Partial Public Class RegistryBuildingsFacade
 
     Public ReadOnly ManProcId As Guid
     Public ReadOnly RegistryDate As Date
