@@ -44,6 +44,22 @@ Public Class OutOfRegistryGenerator
 	Public ShowComments As Boolean
 
 	''' <summary>
+	''' The list of the claims out of the registry (template 449) as of the dates, with the queues
+	''' chosen, sent by the manager named (Nothing: no sender block), for one creditor's extract (its
+	''' contact id) or all (empty).
+	''' </summary>
+	Public Sub New(ByVal procId As LongMgrProcID, ByVal format As CreditorOutOfRegistryFormat, ByVal dates As Date(), ByVal sendingManagerName As String,
+	               ByVal queues As Byte, ByVal creditorContactId As String, ByVal procedureTypeName As String, ByVal percentPrecision As Boolean)
+		MyBase.New(Util.ConvertLongToGuid(449), procId.ManProcID, procId.ManagerID, procId.DeptorID, procId.ProcedureID)
+		allDates = dates
+		managerName = sendingManagerName
+		queueFlags = queues
+		creditorTypeRef = creditorContactId
+		manProcStage = procedureTypeName
+		showClaimHistoryNotes = percentPrecision
+	End Sub
+
+	''' <summary>
 	''' This builds the value for one template parameter and adds exactly one row to
 	''' PreparedParameters.
 	''' </summary>

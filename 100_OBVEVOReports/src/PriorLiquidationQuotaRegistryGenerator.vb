@@ -22,7 +22,7 @@ Public Class PriorLiquidationQuotaRegistryGenerator
 
     Public ShowComments As Boolean = False
     Public CreditorName As String = String.Empty
-    Private Shared _rowsColcList As New List(Of RowsColc)
+    Private Shared _rowsColcList As New List(Of ManagerProcedureLastComment)
     Private Shared creditor_fields As String() = New String() {"creditor_fio", "creditor_rekv", "creditor_adr1", "creditor_adr2", "director", "bank_rekv"}
 
     ''' <summary>
@@ -35,7 +35,7 @@ Public Class PriorLiquidationQuotaRegistryGenerator
     ''' <param name="CreditorId">Creditor Id</param>
     ''' <remarks></remarks>
     Public Sub New(ByVal ProcID As LongMgrProcID, ByVal SelectedDates As Date(), ByVal SendingManagerName As String, ByVal SelectedOption As Byte, ByVal CreditorId As String, ByVal DocumentId As Guid, Optional ByVal ProcedureTypeName As String = "", Optional ByVal checkSignCountForPercent As Boolean = False)
-        MyBase.New(DocumentId, ProcID.CollectorID, ProcID.ManagerID, ProcID.ProcedureID, ProcID.DeptorID, False, Date.MinValue, False)
+        MyBase.New(DocumentId, ProcID.ManProcID, ProcID.ManagerID, ProcID.DeptorID, ProcID.ProcedureID, False, Date.MinValue, False)
         _SelectedDates = SelectedDates
         _senderName = SendingManagerName
         _option = SelectedOption
@@ -44,7 +44,7 @@ Public Class PriorLiquidationQuotaRegistryGenerator
         _CreditorId = CreditorId
 
         _checkSignCountForPercent = checkSignCountForPercent
-        _rowsColcList = RowsColc.GetAll(DB.g_Connection, ProcID.CollectorID)
+        _rowsColcList = ManagerProcedureLastComment.GetAll(DB.g_Connection, ProcID.ManProcID)
 
         ' _ProcedureCreateDate ends up as the latest selected date, or Date.MinValue if none
         ' were selected. Other members read _SelectedDates(0), so the array must not be empty.
@@ -491,7 +491,7 @@ Public Class PriorLiquidationQuotaRegistryGenerator
         ' are limited to dateRegistry.
         Dim claimsList As IEnumerable(Of CreditorRegistryDS.CreditorClaimRow) = RegistryFacade.GetCreditorClaimListByQueue(totals0, queueClaimNumber, claimPartNumber, Date.MaxValue, Nothing).ToList
 
-        Dim allHistories As List(Of CreditorRegistryDS.CreditorClaimHistoryRow) = CreditorClaimHistoryBO.GetListByQueue(totals0, queueClaimNumber, claimPartNumber, byClaimPawn, dateRegistry, claimsList, _rowsColcList, True, Nothing)
+        Dim allHistories As List(Of CreditorRegistryDS.CreditorClaimHistoryRow) = CreditorClaimBO.GetCreditorClaimHistoryByQueue(totals0, queueClaimNumber, claimPartNumber, byClaimPawn, dateRegistry, claimsList, _rowsColcList, True, Nothing)
 
         Dim retStr As New StringBuilder()
         Dim numberConverter As New XmlDocument
@@ -645,7 +645,7 @@ Public Class PriorLiquidationQuotaRegistryGenerator
 
         ' The history-based sum computed here is the paid total that is printed and used for
         ' the percentage.
-        _totalPaid = CreditorClaimHistoryBO.GetListByQueue(_args, queueClaimNumber, claimPartNumber, dateRegistry, claimsList, _rowsColcList)
+        _totalPaid = RegistryFacade.TotalSumImpactOfPledge(_args, queueClaimNumber, claimPartNumber, dateRegistry, claimsList, _rowsColcList)
 
         ' The divisor is the claimed total for the whole queue (part 0), not just this part.
         ' Example: 25,000 paid against a queue total of 200,000 shows 12.50%.

@@ -47,7 +47,7 @@ Public Class RegistryGenerator
     Private _closeDate As Date
     Private Shared _CreditorContactID As String = String.Empty
     Private Shared _newRegistryList As List(Of CreditorRegistryWithNote)
-    Private Shared _paymentItems As New List(Of RegistryPaymentItem)
+    Private Shared _paymentItems As New List(Of ManagerProcedureLastComment)
 
     Public CreditorName As String
 
@@ -57,6 +57,26 @@ Public Class RegistryGenerator
     Private Shared _histPercentPrecision As Boolean
 
 #End Region
+
+    ''' <summary>
+    ''' The registry of the creditors' claims (template 206) of the procedure as of the dates: in the
+    ''' format and of the queues chosen, sent by the manager named (Nothing: no sender block), for one
+    ''' creditor's extract (its contact id) or all (empty).
+    ''' </summary>
+    Public Sub New(ByVal procId As LongMgrProcID, ByVal registryFormat As CreditorRegistryFormat, ByVal registryOption As CreditorRegistryOption,
+                   ByVal dates As Date(), ByVal sendingManagerName As String, ByVal queue As Byte, ByVal creditorContactId As String,
+                   ByVal verdictName As String, ByVal closeDate As Date, ByVal histPercentPrecision As Boolean)
+        MyBase.New(Util.ConvertLongToGuid(206), procId.ManProcID, procId.ManagerID, procId.DeptorID, procId.ProcedureID)
+        _registryFormat = registryFormat
+        _option = registryOption
+        _Date = dates
+        _sendingManagerName = sendingManagerName
+        _queue = queue
+        _CreditorContactID = creditorContactId
+        _verdictName = verdictName
+        _closeDate = closeDate
+        _histPercentPrecision = histPercentPrecision
+    End Sub
 
     ''' <summary>
     ''' Builds the value for one template parameter, chosen by its upper-cased name, and adds
@@ -854,7 +874,7 @@ Public Class RegistryGenerator
         ' Claims are taken up to Date.MaxValue, meaning all of them. Payments are still
         ' limited to dateRegistry.
         Dim claimRows = RegistryFacade.GetCreditorClaimListByQueue(args, queue, part, Date.MaxValue).ToList()
-        Dim paymentList As List(Of CreditorRegistryDS.CreditorClaimHistoryRow) = CType(RegistryPayments.GetPaymentList(args, queue, part, isClaimToPercent, dateRegistry, claimRows, _paymentItems, True, Nothing), List(Of CreditorRegistryDS.CreditorClaimHistoryRow))
+        Dim paymentList As List(Of CreditorRegistryDS.CreditorClaimHistoryRow) = CType(CreditorClaimBO.GetCreditorClaimHistoryByQueue(args, queue, part, isClaimToPercent, dateRegistry, claimRows, _paymentItems, True, Nothing), List(Of CreditorRegistryDS.CreditorClaimHistoryRow))
 
         Dim sb As StringBuilder = New StringBuilder()
         Dim doc As New XmlDocument()
@@ -1123,12 +1143,12 @@ Public Class RegistryGenerator
         Dim mycl As IEnumerable(Of CreditorRegistryDS.CreditorClaimRow) = Nothing
 
         'Собираем список "исполнительных производств" от всего "Реестра" (+ия со сбросом суммы, а не процентов)
-        mycl = RegistryPayments.GetClaimList(args, _
+        mycl = CreditorClaimHistoryBO.GetListByQueue(args, _
                                    queue, _
                                    CreditorClaimBO.ConvertClaimPart(queue, part), dateRegistry, False) _
                                    .Where(Function(c) c._queue = queue AndAlso c._part = part).ToList
 
-        Dim PaymentList As Double = RegistryPayments.GetPaidSum(args, _
+        Dim PaymentList As Double = RegistryFacade.TotalSumImpactOfPledge(args, _
                                         queue, _
                                         part, dateRegistry, mycl, _paymentItems)
 

@@ -112,7 +112,7 @@ Public Class ClaimItem
 End Class
 
 ''' <summary>The comment of the last repayment of a claim, as the registry prints it beside the claim.</summary>
-Public Class ManagerProcedureLastComment
+Partial Public Class ManagerProcedureLastComment
     Public Property ClaimId As Guid
     Public Property HistoryId As Guid
     Public Property Comment As String
