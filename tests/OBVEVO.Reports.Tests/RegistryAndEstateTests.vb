@@ -1,0 +1,172 @@
+Imports System.IO
+Imports System.Text
+Imports Npgsql
+Imports OBVEVO.Common
+Imports OBVEVO.Data
+Imports OBVEVO.Reports
+
+' The tests of this assembly share the program's one connection (DB.g_Connection) and settings.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' A procedure in competitive proceedings with one creditor's claim in the first queue, an item of
+''' its estate and a member of its team, in a database made from Schema/ama-pg.sql (server as in
+''' GenerationTests), opened through the program's settings file.
+''' </summary>
+Public Class RegistryAndEstateTests
+    Implements IDisposable
+
+    Private ReadOnly _host As String = Env("AMA_TEST_PGHOST", "localhost")
+    Private ReadOnly _port As String = Env("AMA_TEST_PGPORT", "5432")
+    Private ReadOnly _user As String = Env("AMA_TEST_PGUSER", "postgres")
+    Private ReadOnly _password As String = Env("AMA_TEST_PGPASSWORD", "postgres")
+    Private ReadOnly _appData As String = Path.Combine(Path.GetTempPath(), "ama-reports-tests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _database As String = "ama_test_" & Guid.NewGuid().ToString("N")
+
+    Private ReadOnly _manProcId As Guid = Guid.NewGuid()
+    Private ReadOnly _managerId As Guid = Guid.NewGuid()
+    Private ReadOnly _procedureId As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)
+    Private ReadOnly _deptorId As Guid = Guid.NewGuid()
+    Private ReadOnly _creditorId As Guid = Guid.NewGuid()
+    Private ReadOnly _claimDate As New Date(2024, 3, 1)
+
+    Private Shared Function Env(name As String, defaultValue As String) As String
+        Dim value = Environment.GetEnvironmentVariable(name)
+        Return If(String.IsNullOrEmpty(value), defaultValue, value)
+    End Function
+
+    Private Function ConnectionString(database As String) As String
+        Return New NpgsqlConnectionStringBuilder() With {.Host = _host, .Port = Integer.Parse(_port), .Username = _user, .Password = _password, .Database = database, .Pooling = False}.ToString()
+    End Function
+
+    Private Sub Execute(database As String, sql As String, ParamArray values As Object())
+        Using connection As New NpgsqlConnection(ConnectionString(database))
+            connection.Open()
+            Using command As New NpgsqlCommand(sql, connection)
+                For i As Integer = 0 To values.Length - 1
+                    command.Parameters.AddWithValue("p" & i, values(i))
+                Next
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Public Sub New()
+        Execute("postgres", "CREATE DATABASE " & _database)
+        Execute(_database, File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")))
+        Execute(_database, "INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО ""Ромашка""')", _deptorId)
+        Execute(_database, "INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
+        Execute(_database, "INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start) VALUES (@p0, @p1, @p2, @p3, @p4)",
+                _manProcId, _managerId, _procedureId, _deptorId, New Date(2024, 1, 1))
+        Execute(_database, "INSERT INTO Contact (contact_id, lastname, inn) VALUES (@p0, 'ПАО Банк', '7700000001')", _creditorId)
+        Dim registryId = Guid.NewGuid()
+        Dim claimId = Guid.NewGuid()
+        Execute(_database, "INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p1, @p2, 'ПАО Банк', 1, 0, 1, @p3)",
+                registryId, _manProcId, _creditorId, _claimDate)
+        Execute(_database, "INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim_group_id, claim, claim_sum, date_in, claim_date, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, @p0, 'Кредитный договор № 7', 125000, @p4, @p4, true, 1)",
+                claimId, registryId, _manProcId, _creditorId, _claimDate)
+
+        Dim folder = Path.Combine(_appData, "EvvoTo", "AMA")
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "settings.config"),
+            "<?xml version=""1.0"" encoding=""utf-8""?><settings>" &
+            "<DBTYPE>PG</DBTYPE><DBSERVER>" & _host & "</DBSERVER><DBPORT>" & _port & "</DBPORT>" &
+            "<DBNAME>" & _database & "</DBNAME><DBUSER>" & _user & "</DBUSER>" &
+            "<DBPASSWORD>" & _password & "</DBPASSWORD><SSL>False</SSL></settings>")
+        Environment.SetEnvironmentVariable("APPDATA", _appData)
+        Settings.Instance.Reload()
+        DB.CloseDatabaseConnection()
+        Assert.True(DB.OpenDatabaseConnectionBySettingsConfig(False))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DB.CloseDatabaseConnection()
+        Execute("postgres", "DROP DATABASE IF EXISTS " & _database & " WITH (FORCE)")
+        If Directory.Exists(_appData) Then Directory.Delete(_appData, True)
+    End Sub
+
+    <Fact>
+    Public Sub RegistryGeneratorListsTheClaimOfTheFirstQueue()
+        Dim documentId = Util.ConvertLongToGuid(206)
+        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Реестр', 'registry.xslt', 'html', 1, false, false)", documentId)
+        Execute(_database, "INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES ('Первая очередь', 1, 'preconstructed', 'REGISTRYNEW.FIRSTQUEUECLAIM', @p0, true)", Util.ConvertLongToGuid(900101))
+        Execute(_database, "INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", documentId, Util.ConvertLongToGuid(900101))
+        Dim templates = Path.Combine(AppContext.BaseDirectory, "xslt")
+        Directory.CreateDirectory(templates)
+        File.WriteAllText(Path.Combine(templates, "registry.xslt"),
+            "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""><xsl:template match=""/parameters""><html><body><xsl:copy-of select="".""/></body></html></xsl:template></xsl:stylesheet>", Encoding.UTF8)
+
+        Dim gen As New RegistryGenerator(LongMgrProcID.Create(_manProcId, _managerId, _procedureId, _deptorId), RegistryGenerator.CreditorRegistryFormat.New,
+                                         RegistryGenerator.CreditorRegistryOption.All, {New Date(2024, 6, 1)}, Nothing, RegistryGenerator.Queue1, String.Empty,
+                                         "Конкурсное производство", Date.MinValue, False)
+        gen.PrepareParameters(documentId)
+        Dim xml As String = Nothing
+        gen.OutputBuffer(xml)
+
+        Assert.Contains("<creditor_id>" & _creditorId.ToString() & "</creditor_id><creditor_no>1</creditor_no>", xml)
+        Assert.Contains("Кредитный договор № 7", xml)
+    End Sub
+
+    <Fact>
+    Public Sub EstateElementMadeByItsKeyListsTheItemsOfTheEstate()
+        Execute(_database, "INSERT INTO ItemList (item_id, manproc_id, group_id, name, made_year, item_exclude, item_sold) VALUES (@p0, @p1, @p2, 'Экскаватор ЭО-2621', 2012, false, false)",
+                Guid.NewGuid(), _manProcId, DBCommon.GetGuid(DBCommon.SystemItemGroups.Equipment))
+        Dim documentId = Util.ConvertLongToGuid(900201)
+        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Справка', 'estate.xslt', 'html', 1, false, false)", documentId)
+        Dim templates = Path.Combine(AppContext.BaseDirectory, "xslt")
+        Directory.CreateDirectory(templates)
+        File.WriteAllText(Path.Combine(templates, "estate.xslt"), "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""/>", Encoding.UTF8)
+        Dim gen As New DocumentGenerator(documentId, _manProcId, _managerId, _procedureId, _deptorId, Guid.Empty, Guid.Empty, False, False)
+        gen.PrepareParameters(documentId)
+
+        Documents.TheInstance.Init()
+        Dim element = CS.ReportLib.ElementFactory.TheInstance.Produce("ИМУЩЕСТВО")
+        Assert.IsType(Of EItemList)(element)
+        element.Eval(gen)
+
+        Dim km = element.GetAttributes().Cast(Of CS.ReportLib.IAttribute)().First(Function(a) a.Name = "Список_имущества_КМ")
+        Dim page = File.ReadAllText(CType(km.Value, CS.ReportLib.TempHtmlData).HtmlFilePath)
+        Assert.Contains("<div>Машины и оборудование:</div>", page)
+        Assert.Contains("<li>Экскаватор ЭО-2621</li>", page)
+    End Sub
+
+    <Fact>
+    Public Sub PremisesRegistryShowsTheBuildingWithItsClaim()
+        Dim buildingId = Guid.NewGuid()
+        Execute(_database, "INSERT INTO Building (building_id, manproc_id, name, number, address, fulladdress) VALUES (@p0, @p1, 'Дом 1', 3, 'ул. Садовая, 5', 'г. Тверь, ул. Садовая, 5')", buildingId, _manProcId)
+        Dim registryId = Guid.NewGuid()
+        Dim claimId = Guid.NewGuid()
+        Execute(_database, "INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in, building_id) VALUES (@p0, @p1, @p2, 'ПАО Банк', 100, 0, 1, @p3, @p4)",
+                registryId, _manProcId, _creditorId, _claimDate, buildingId)
+        Execute(_database, "INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim, building_id, building_info, building_sum, building_rest, date_in, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, 'Договор участия № 12', @p4, 'кв. 45', 3500000, 500000, @p5, true, 1)",
+                claimId, registryId, _manProcId, _creditorId, buildingId, _claimDate)
+        Dim context As New RegistryBuildingsContext(_manProcId, New Date(2024, 6, 1), False, Nothing)
+
+        Dim registry As New ERegistryBuildings()
+        registry.Eval(context)
+
+        Dim building = registry.Children.Single()
+        Dim claim = building.Children.OfType(Of EClaimBuildings)().Single()
+        Dim summary = building.Children.OfType(Of EBuildingSummary)().Single()
+        Assert.Equal("Дом 1, г. Тверь, ул. Садовая, 5", Attr(building, "nameaddress"))
+        Assert.Equal("3.1", Attr(claim, "creditor_number"))
+        Assert.Equal("кв. 45", Attr(claim, "building_info"))
+        Assert.Equal(500000D.ToString("N2", Globalization.CultureInfo.GetCultureInfo("ru-RU")), Attr(summary, "sum_rest"))
+    End Sub
+
+    <Fact>
+    Public Sub TeamCostsAccrueUpToTheDateAskedOnly()
+        Execute(_database, "INSERT INTO ManagerProcedureTeam (team_id, manproc_id, category_id, amount, regularity, starting_date, expiration_type, expiration_date) VALUES (@p0, @p1, @p2, 3000, 1, @p3, 0, @p4)",
+                Guid.NewGuid(), _manProcId, Guid.Empty, New Date(2024, 2, 1), New Date(2024, 12, 31))
+        Dim procedure = Data.BO.ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
+
+        Dim total = New OutsourceVolumeCalculator(procedure).CalcTotalAtDate(New Date(2024, 2, 16), {Guid.Empty}, New Date(2024, 12, 31))
+
+        Assert.Equal(1500D, total)
+    End Sub
+
+    Private Shared Function Attr(element As CS.ReportLib.Element, name As String) As Object
+        Return element.GetAttributes().Cast(Of CS.ReportLib.IAttribute)().First(Function(a) a.Name = name).Value
+    End Function
+
+End Class
