@@ -6,6 +6,7 @@ Imports log4net
 Imports OBVEVO.Common
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
+Imports Data = OBVEVO.Data
 
 
 Namespace Global.Reports
