@@ -125,6 +125,8 @@ Partial Public MustInherit Class BaseGenerator
         End If
 
         If isUserDocument Then
+            ' The document makes its elements by the keys of its template; Documents registers them.
+            Documents.TheInstance.Init()
             UserDocument = New AMADocument(row, Me, DocumentGenerator.EngineFor(row))
             Return
         End If

@@ -108,20 +108,20 @@ Public Class RegistryAndEstateTests
     End Sub
 
     <Fact>
-    Public Sub EstateElementMadeByItsKeyListsTheItemsOfTheEstate()
+    Public Sub WordTemplateMakesTheEstateElementByItsKeyAndItListsTheItems()
         Execute(_database, "INSERT INTO ItemList (item_id, manproc_id, group_id, name, made_year, item_exclude, item_sold) VALUES (@p0, @p1, @p2, 'Экскаватор ЭО-2621', 2012, false, false)",
                 Guid.NewGuid(), _manProcId, DBCommon.GetGuid(DBCommon.SystemItemGroups.Equipment))
+        ' A Word template of the examples whose element keys the document row holds (as after a scan).
         Dim documentId = Util.ConvertLongToGuid(900201)
-        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Справка', 'estate.xslt', 'html', 1, false, false)", documentId)
-        Dim templates = Path.Combine(AppContext.BaseDirectory, "xslt")
-        Directory.CreateDirectory(templates)
-        File.WriteAllText(Path.Combine(templates, "estate.xslt"), "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""/>", Encoding.UTF8)
+        Dim template = Encoding.UTF8.GetBytes("estate template")
+        Directory.CreateDirectory(Settings.Instance.UserTemplateExampleFolder)
+        File.WriteAllBytes(Path.Combine(Settings.Instance.UserTemplateExampleFolder, "estate.docx"), template)
+        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank, checksumm, elems, fields) VALUES (@p0, 'Справка', 'estate.docx', 'word', 1, false, false, @p1, @p2, @p3)",
+                documentId, Util.MD5SUM(template), Util.Array2String(New ArrayList From {"ИМУЩЕСТВО"}), Util.Array2String(New ArrayList()))
+
         Dim gen As New DocumentGenerator(documentId, _manProcId, _managerId, _procedureId, _deptorId, Guid.Empty, Guid.Empty, False, False)
         gen.PrepareParameters(documentId)
-
-        Documents.TheInstance.Init()
-        Dim element = CS.ReportLib.ElementFactory.TheInstance.Produce("ИМУЩЕСТВО")
-        Assert.IsType(Of EItemList)(element)
+        Dim element = gen.UserDocument.GetElements().OfType(Of EItemList)().Single()
         element.Eval(gen)
 
         Dim km = element.GetAttributes().Cast(Of CS.ReportLib.IAttribute)().First(Function(a) a.Name = "Список_имущества_КМ")
