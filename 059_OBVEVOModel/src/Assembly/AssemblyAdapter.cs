@@ -1,3 +1,5 @@
+using GARTARO.NameDeclension.Core;
+using OBVEVO.Domain.Declension;
 using System;
 using System.Collections.Generic;
 using System.Text;
@@ -8,13 +10,11 @@ using OBVEVO.Common.CS.DataMap;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Domain.DataTransfer;
 using OBVEVO.Domain.CreditorMeetings;
 using OBVEVO.Domain.CreditorMeetings.Agenda;
 using OBVEVO.Domain.CreditorMeetings.Claim;
 using OBVEVO.Domain.CreditorMeetings.Member;
 using OBVEVO.Model.Base;
-using GALRIRIX.Domain.DataTransfer.Model;
 using BO = OBVEVO.Data.BO;
 
 namespace OBVEVO.Model.Assembly
@@ -1077,7 +1077,7 @@ namespace OBVEVO.Model.Assembly
             }
             message.Append(BO.ManagerProcedureBO.GetLongFoundation(managerProc.manproc_id, deptor.deptor_id, manager.manager_id, false, true));
             message.Append(Environment.NewLine + Environment.NewLine + "Настоящим " + headerPhrase + " уведомляет о проведении собрания кредиторов " +
-                                "" + StringUtils.GetTextToPadezh(deptor.name, Padezh.Родительный) + ". ");
+                                "" + DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.Genitive) + ". ");
             message.Append("Собрание кредиторов состоится " +
                 AssemblyDate.ToShortDateString() + " г. в " +
                 AssemblyDate.Hour.ToString() + " часов " +
@@ -1275,15 +1275,15 @@ namespace OBVEVO.Model.Assembly
             {
                 string initials = StringUtils.FullName(BO.ManagerProcedureBO.CheckDBNull(deptor, "first_name", string.Empty),
                 BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty));
-                adressee = StringUtils.GetTextToPadezh(initials.Equals(string.Empty) ? "____________" : initials, Padezh.Родительный);
+                adressee = DeclensionUtils.GetTextToPadezh(initials.Equals(string.Empty) ? "____________" : initials, Padezh.Genitive);
             }
             else
             {
                 adressee = deptor.name;
             }
             message.Append(BO.ManagerProcedureBO.GetLongFoundation(managerProc.manproc_id, deptor.deptor_id, manager.manager_id, false, true));
-            message.Append(" Настоящим " + headerPhrase + " уведомляет о проведении собрания работников, бывших работников " + StringUtils.GetTextToPadezh(deptor.name,
-                Padezh.Родительный) + ". ");
+            message.Append(" Настоящим " + headerPhrase + " уведомляет о проведении собрания работников, бывших работников " + DeclensionUtils.GetTextToPadezh(deptor.name,
+                Padezh.Genitive) + ". ");
             message.Append("Собрание состоится " + AssemblyDate.ToShortDateString() + " г. в " +
                 AssemblyDate.Hour.ToString() + "." + AssemblyDate.Minute.ToString().ToString().PadLeft(2, '0') + " (здесь и далее по тексту – время местное) по адресу: " +
                 DeleteZeros(АдресСобрания.AddressString) + ", со следующей повесткой дня: " + Environment.NewLine);
@@ -1322,14 +1322,14 @@ namespace OBVEVO.Model.Assembly
             }
             message.Append(BO.ManagerProcedureBO.GetLongFoundation(managerProc.manproc_id, deptor.deptor_id, manager.manager_id, false, true));
             message.Append(Environment.NewLine + "Настоящим " + headerPhrase + " уведомляет о проведении собрания работников, бывших работников " +
-                StringUtils.GetTextToPadezh(deptor.name, Padezh.Родительный) + "в форме заочного голосования. Повестка дня собрания: " + Environment.NewLine);
+                DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.Genitive) + "в форме заочного голосования. Повестка дня собрания: " + Environment.NewLine);
             message.Append(GetAgendaText());
             message.Append("Для участия в голосовании по вопросам повестки необходимо заполнить приложенные к настоящему уведомлению бюллетени для голосования" +
                 " по правилам, описанным в заполняемом бюллетене, и направить по адресу: ");
             message.Append(DeleteZeros(АдресСобрания.AddressString) + " заполненные бюллетени для голосования с приложением надлежащим образом заверенных " +
                 "копий следующих документов: паспорта или иного документа, удостоверяющего личность лица, подписавшего бюллетень, " +
                 "надлежащим образом оформленной доверенности (в случае подписания представителем), иных документов, подтверждающих полномочия на участие в собрании работников, бывших работников " +
-                StringUtils.GetTextToPadezh(deptor.name, Padezh.Родительный) + " (при наличии). " +
+                DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.Genitive) + " (при наличии). " +
                 "Дата и время окончания приёма бюллетеней: " +
                 AssemblyDate.ToShortDateString() + " г. в " + AssemblyDate.Hour.ToString() + "." + AssemblyDate.Minute.ToString().ToString().PadLeft(2, '0') + " по местному времени.");
             return message.ToString();
@@ -1357,20 +1357,20 @@ namespace OBVEVO.Model.Assembly
             string _m_snils = manager.IssnilsNull() ? "________________" : BO.ManagerProcedureBO.GetSnilsWithMask(manager.snils);
             string _m_adress = manager.Isc_addressNull() ? "____________" : manager.c_address;
             string _m_sro;
-            if (manager.IsshortsroNull()) _m_sro = manager.IsmemberofNull() ? "____________" : StringUtils.GetTextToPadezh(manager.memberof, Padezh.Родительный);
-            else _m_sro = BO.ManagerBO.GetSroNameToPadezh(manager.shortsro, Padezh.Родительный);
+            if (manager.IsshortsroNull()) _m_sro = manager.IsmemberofNull() ? "____________" : DeclensionUtils.GetTextToPadezh(manager.memberof, Padezh.Genitive);
+            else _m_sro = BO.ManagerBO.GetSroNameToPadezh(manager.shortsro, Padezh.Genitive);
             string _m_sro_ogrn = manager.Issro_ogrnNull() ? "________________" : manager.sro_ogrn;
             string _m_sro_inn = manager.Issro_innNull() ? "____________" : manager.sro_inn;
             string _m_sro_address = manager.Issro_addressNull() ? "____________" : manager.sro_address;
             string _assemblyDate = _assemblyRow.Isassembly_dateNull() ? "____________" : _assemblyRow.assembly_date.ToShortDateString();
 
             string _appointment, _action, _manager_adr, managerPost = " ", _all_d_name;
-            string _m_name = StringUtils.GetTextToPadezh(
+            string _m_name = DeclensionUtils.GetTextToPadezh(
                 StringUtils.FullName(BO.ManagerProcedureBO.CheckDBNull(deptor, "first_name", string.Empty),
-                BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty)), Padezh.Именительный);
-            string _all_m_name = StringUtils.GetTextToPadezh(
+                BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty)), Padezh.Nominative);
+            string _all_m_name = DeclensionUtils.GetTextToPadezh(
                 StringUtils.FullName(BO.ManagerProcedureBO.CheckDBNull(deptor, "first_name", string.Empty),
-                BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty)), Padezh.Родительный);
+                BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty)), Padezh.Genitive);
             // The leading semicolon is an empty statement and has no effect.
             ; StringBuilder fioBuilder = new StringBuilder();
             // If the appointment is described separately, fioBuilder starts empty, and the role
@@ -1563,7 +1563,7 @@ namespace OBVEVO.Model.Assembly
             }
             message.Append(BO.ManagerProcedureBO.GetLongFoundation(managerProc.manproc_id, deptor.deptor_id, manager.manager_id, false, true));
             message.Append(Environment.NewLine + Environment.NewLine + "Настоящим " + headerPhrase + " уведомляет о проведении собрания участников строительства " +
-                StringUtils.GetTextToPadezh(deptor.name, Padezh.Родительный) + ". ");
+                DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.Genitive) + ". ");
             message.Append("Собрание участников строительства состоится " + AssemblyDate.ToShortDateString() + " г. в " + AssemblyDate.Hour.ToString() + " часов " +
                 AssemblyDate.Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени по адресу: " + DeleteZeros(АдресСобрания.AddressString) +
                 ", со следующей повесткой дня: " + Environment.NewLine);
@@ -1614,8 +1614,8 @@ namespace OBVEVO.Model.Assembly
             string _m_snils = manager.IssnilsNull() ? "________________" : BO.ManagerProcedureBO.GetSnilsWithMask(manager.snils);
             string _m_adress = manager.Isc_addressNull() ? "____________" : manager.c_address;
             string _m_sro;
-            if (manager.IsshortsroNull()) _m_sro = manager.IsmemberofNull() ? "____________" : StringUtils.GetTextToPadezh(manager.memberof, Padezh.Родительный);
-            else _m_sro = BO.ManagerBO.GetSroNameToPadezh(manager.shortsro, Padezh.Родительный);
+            if (manager.IsshortsroNull()) _m_sro = manager.IsmemberofNull() ? "____________" : DeclensionUtils.GetTextToPadezh(manager.memberof, Padezh.Genitive);
+            else _m_sro = BO.ManagerBO.GetSroNameToPadezh(manager.shortsro, Padezh.Genitive);
             string _m_sro_ogrn = manager.Issro_ogrnNull() ? "________________" : manager.sro_ogrn;
             string _m_sro_inn = manager.Issro_innNull() ? "____________" : manager.sro_inn;
             string _m_sro_address = manager.Issro_addressNull() ? "____________" : manager.sro_address;
@@ -1776,20 +1776,20 @@ namespace OBVEVO.Model.Assembly
             string _m_snils = manager.IssnilsNull() ? "________________" : BO.ManagerProcedureBO.GetSnilsWithMask(manager.snils);
             string _m_adress = manager.Isc_addressNull() ? "____________" : manager.c_address;
             string _m_sro;
-            if (manager.IsshortsroNull()) _m_sro = manager.IsmemberofNull() ? "____________" : StringUtils.GetTextToPadezh(manager.memberof, Padezh.Родительный);
-            else _m_sro = BO.ManagerBO.GetSroNameToPadezh(manager.shortsro, Padezh.Родительный);
+            if (manager.IsshortsroNull()) _m_sro = manager.IsmemberofNull() ? "____________" : DeclensionUtils.GetTextToPadezh(manager.memberof, Padezh.Genitive);
+            else _m_sro = BO.ManagerBO.GetSroNameToPadezh(manager.shortsro, Padezh.Genitive);
             string _m_sro_ogrn = manager.Issro_ogrnNull() ? "________________" : manager.sro_ogrn;
             string _m_sro_inn = manager.Issro_innNull() ? "____________" : manager.sro_inn;
             string _m_sro_address = manager.Issro_addressNull() ? "____________" : manager.sro_address;
             string _assemblyDate = _assemblyRow.Isassembly_dateNull() ? "____________" : _assemblyRow.assembly_date.ToShortDateString();
 
             string _appointment, _action, _manager_adr, managerPost = " ", _all_d_name;
-            string _m_name = StringUtils.GetTextToPadezh(
+            string _m_name = DeclensionUtils.GetTextToPadezh(
                 StringUtils.FullName(BO.ManagerProcedureBO.CheckDBNull(deptor, "first_name", string.Empty),
-                BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty)), Padezh.Именительный);
-            string _all_m_name = StringUtils.GetTextToPadezh(
+                BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty)), Padezh.Nominative);
+            string _all_m_name = DeclensionUtils.GetTextToPadezh(
                 StringUtils.FullName(BO.ManagerProcedureBO.CheckDBNull(deptor, "first_name", string.Empty),
-                BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty)), Padezh.Родительный);
+                BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty)), Padezh.Genitive);
             ; StringBuilder fioBuilder = new StringBuilder();
             GetManagerFoundation(managerProc, fioBuilder);
             var procedureType = DBCommon.GetProcedureType(managerProc.procedure_id);
@@ -1976,7 +1976,7 @@ namespace OBVEVO.Model.Assembly
 
             message.Append(BO.ManagerProcedureBO.GetLongFoundation(managerProc.manproc_id, deptor.deptor_id, manager.manager_id, false, true));
             message.Append(" Настоящим " + _procKind + " уведомляет о проведении заседания комитета кредиторов " +
-                StringUtils.GetTextToPadezh(deptor.name, Padezh.Родительный) + ". ");
+                DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.Genitive) + ". ");
             message.Append("Заседание комитета кредиторов состоится " +
                 AssemblyDate.ToShortDateString() + " г. в " +
                 AssemblyDate.Hour.ToString() + " часов " +
@@ -2049,9 +2049,9 @@ namespace OBVEVO.Model.Assembly
             string barmessage = "Настоящим " + _procKind + " сообщает, что ";
             barmessage += Done ? "на заседании комитета кредиторов " : "заседание комитета кредиторов ";
 
-            string _m_name = StringUtils.GetTextToPadezh(
+            string _m_name = DeclensionUtils.GetTextToPadezh(
                 StringUtils.FullName(BO.ManagerProcedureBO.CheckDBNull(deptor, "first_name", string.Empty),
-                BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty)), Padezh.Родительный);
+                BO.ManagerProcedureBO.CheckDBNull(deptor, "middle_name", string.Empty), BO.ManagerProcedureBO.CheckDBNull(deptor, "last_name", string.Empty)), Padezh.Genitive);
             if (managerProc.p_shortname.Equals("РИ") || managerProc.p_shortname.Equals("РД"))
             {
                 _d_name = _m_name;
@@ -2128,7 +2128,7 @@ namespace OBVEVO.Model.Assembly
             {
                 // beginFoundation chooses the document type named at the start: "Определением"
                 // (ruling) or "Решением" (decision).
-                if (row.beginFoundation)
+                if (row.beginFoundation != 0)
                 {
                     foundation.Append("Определением ");
                 }
@@ -2141,7 +2141,7 @@ namespace OBVEVO.Model.Assembly
                     foundation.Append(" " + temp.Contact[0].lastname);
                 }
                 // The genitive form of the judge contact's last name is appended.
-                string resultStr = StringUtils.GetTextToPadezh(temp.Contact[0].lastname, Padezh.Родительный);
+                string resultStr = DeclensionUtils.GetTextToPadezh(temp.Contact[0].lastname, Padezh.Genitive);
                 foundation.Append(resultStr + " от ");
                 foundation.Append(row.procedure_start.ToShortDateString() + " г. ");
                 if (!row.Isproc_start_resoluteNull())
@@ -2164,14 +2164,14 @@ namespace OBVEVO.Model.Assembly
             ManagerProcedureDS.ManagerProcedureRow row = managerProc;
             // Nothing is written when the appointment is described elsewhere. Callers test
             // fioBuilder.Length to choose the letter case that follows.
-            if (row.appointFoundation) return;
+            if (row.appointFoundation != 0) return;
             ContactDS temp = BO.ContactBO.GetById(row.contact_id);
             if (temp.Contact.Count > 0)
             {
                 foundation.Append("Определением ");
                 if (temp.Contact[0].IslastnameNull()) foundation.Append(" " + temp.Contact[0].lastname);
 
-                string resultStr = StringUtils.GetTextToPadezh(temp.Contact[0].lastname, Padezh.Родительный);
+                string resultStr = DeclensionUtils.GetTextToPadezh(temp.Contact[0].lastname, Padezh.Genitive);
                 foundation.Append(resultStr + " от ");
                 foundation.Append(row.assigned_manager_date.ToShortDateString() + " г. ");
                 if (!row.Isassigned_manager_resoluteNull())
@@ -2567,7 +2567,8 @@ namespace OBVEVO.Model.Assembly
 
         public AssemblyDS.AssemblyRow CreateToDB()
         {
-            return BO.AssemblyBO.Create(_assemblyDS);
+            BO.AssemblyBO.Create(_assemblyDS);
+            return _assemblyDS.Assembly.Count > 0 ? _assemblyDS.Assembly[0] : null;
         }
 
         public bool DeleteToDB()

@@ -1,3 +1,5 @@
+using GARTARO.NameDeclension.Core.MorpherDeclension;
+using OBVEVO.Domain.Declension;
 using System;
 using System.CodeDom.Compiler;
 using System.Collections.Generic;
@@ -798,13 +800,13 @@ namespace OBVEVO.Model.Assembly
                         && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)))
                     {
                         text = "Финансовый управляющий ознакомил присутствующих с отчетом о своей деятельности и о ходе проведения процедуры реструктуризации долгов в отношении "
-                            + ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Родительный, !debRow.sex) + " и приложенными к нему материалами. ";
+                            + ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Genitive, !debRow.sex) + " и приложенными к нему материалами. ";
                     }
                     else if (agendaRow.названиеВопроса.StartsWith("Отчет финансового управляющего")
                         && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)))
                     {
                         text = "Финансовый управляющий ознакомил присутствующих с отчетом о своей деятельности и о ходе проведения процедуры реализации имущества в отношении "
-                            + ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Родительный, !debRow.sex) + " и приложенными к нему материалами. ";
+                            + ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Genitive, !debRow.sex) + " и приложенными к нему материалами. ";
                     }
                     stringBuilder.Append("<p>")
                     .Append("<b>По вопросу №")

@@ -83,11 +83,11 @@ namespace OBVEVO.Model.Assembly
             // Stage-3 creditors are added only when their ContactId is not already in the list, so
             // a contact found in the stage-10 pass keeps that entry and is never duplicated. The
             // check runs against the growing list, making it quadratic in the number of creditors.
-            creditors.AddRange(lstSecondFinding.Where(x => !creditors.Any(c => c.ContactId == x.ContactId)));
+            creditors.AddRange(lstSecondFinding.Where(x => !creditors.Any(c => c.Id == x.Id)));
             // Building creditors come last and are skipped for any ContactId already taken from
             // stage 10 or stage 3; dropping these filters would list the same contact more than
             // once in the notification.
-            creditors.AddRange(lstThirdFinding.Where(x => !creditors.Any(c => c.ContactId == x.ContactId)));
+            creditors.AddRange(lstThirdFinding.Where(x => !creditors.Any(c => c.Id == x.Id)));
             log.WarnFormat("JsonDBFactory закончили выполнение " + nameof(GetCreditorsBuildersForNotification));
             log.WarnFormat("AssemblyController закончили выполнение GetCreditorsForNotification");
             return JsonConvert.SerializeObject(creditors);
@@ -133,7 +133,7 @@ namespace OBVEVO.Model.Assembly
         {
             log.WarnFormat("JsonDBFactory начали выполнение SummationDuplicateCreditors");
             List<CreditorMember> lstFinding = new List<CreditorMember>();
-            foreach (var items in creditors.GroupBy(x => x.ContactId))
+            foreach (var items in creditors.GroupBy(x => x.Id))
             {
                 var item = items.First();
                 // Without this the += below would keep the total null, because adding to a null

@@ -4,13 +4,8 @@ using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using static OBVEVO.Data.ContactDS;
-using OBVEVO.Domain.Claim;
 using OBVEVO.Domain.CreditorMeetings.Claim;
 using OBVEVO.Domain.CreditorMeetings.Member;
-using OBVEVO.Model.Contact;
-using OBVEVO.Model.Manager;
-using OBVEVO.Model.Meetings.Helpers;
-using OBVEVO.NameDeclension.Core;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -66,7 +61,7 @@ namespace OBVEVO.Model.Assembly
                             // This is assigned, not added, so the value left is the building sum
                             // over all included claims gathered so far, taken from the last
                             // non-historic registry.
-                            sumRestInCalcTypePart1 = currentClaims.Sum(c => c._buildingSum);
+                            sumRestInCalcTypePart1 = currentClaims.Sum(c => c.building_sum);
                         }
                     }
                 }
@@ -246,7 +241,7 @@ namespace OBVEVO.Model.Assembly
             {
                 EditMode = isEditMode,
                 IgnoreMeetingState = ignoreMeetingState,
-                ContactId = cr._contact_id,
+                Id = cr._contact_id,
                 ContactName = cr.Isname_gNull() || string.IsNullOrEmpty(cr.name_g.Trim()) ? cr.name.Trim() : $"{cr.name.Trim()} {cr.name_g.Trim()}",
                 TypePerson = cr.type_person,
                 IsLiveWell = cr.is_live_well,
@@ -311,7 +306,7 @@ namespace OBVEVO.Model.Assembly
 
             foreach (ContactRow row in contacts.Rows)
             {
-                if (creditors.Any(x => x.ContactId == row.contact_id))
+                if (creditors.Any(x => x.Id == row.contact_id))
                     continue;
 
                 // The voting-dialog mode, which drops unvoted note_vote claims, is used only when

@@ -25,7 +25,7 @@ namespace OBVEVO.Model.Assembly
             // Only claims flagged not_all_vote are considered. They are grouped by claim_id so
             // that one claim shared by several co-creditors is evaluated once for the whole group.
             var notAllVoteIds = creditorRegistryDS.CreditorClaim
-               .Where(x => x.not_all_vote == true)
+               .Where(x => x.claim_is_note_vote == true)
                .ToList()
                .GroupBy(x => x.claim_id);
             var manProcType = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure[0].procedure_id;
@@ -84,7 +84,7 @@ namespace OBVEVO.Model.Assembly
             {
                 // notifyMembers may already hold contacts from earlier passes. The first status
                 // assigned to a contact wins.
-                if (!notifyMembers.Any(x => x.id == row.contact_id))
+                if (!notifyMembers.Any(x => x.Id == row.contact_id))
                 {
                     var claimSum = CalculateCreditorRestSum(manProcId, row, assemblyDate, queuePart, creditorRegistryDS, isMeetingStart);
                     // A contact is added when its own rest is non-zero or NotAllVote, or when it
@@ -128,7 +128,7 @@ namespace OBVEVO.Model.Assembly
             {
                 // The duplicate check by contact id comes before the type check, so a contact
                 // already listed under another status keeps that status.
-                if (!notifyMembers.Any(x => x.id == current.contact_id))
+                if (!notifyMembers.Any(x => x.Id == current.contact_id))
                 {
                     if (current.type_id.Equals(DBCommon.GetGuid(DBCommon.ContactType.Person)))
                     {
@@ -213,7 +213,7 @@ namespace OBVEVO.Model.Assembly
             log.WarnFormat("JsonDBFactory начали выполнение AddWorkersToListForMembers", Array.Empty<object>());
             foreach (var row in contactDS.Contact)
             {
-                if (!creditorMembers.Any(x => x.id == row.contact_id))
+                if (!creditorMembers.Any(x => x.Id == row.contact_id))
                 {
                     if (row.type_id.Equals(DBCommon.GetGuid(DBCommon.ContactType.Person)))
                     {
@@ -249,16 +249,16 @@ namespace OBVEVO.Model.Assembly
             {
                 // A registry row whose creditor is not a contact of this building yields an empty
                 // list, and nothing is added for it.
-                var contactRows = creditors.Contact.Where(x => x.contact_id == reestrRow.creditor_id).ToList();
+                var contactRows = creditors.Contact.Where(x => x.contact_id == reestrRow.contact_id).ToList();
 
                 decimal? sumByClaim = null;
-                var claims = creditorRegistryDS.CreditorClaim.Where(x => x.creditor_registry_id == reestrRow.creditor_registry_id);
+                var claims = creditorRegistryDS.CreditorClaim.Where(x => x.registry_id == reestrRow.registry_id);
                 if (claims.Any())
                 {
                     // Summing over an empty set would give 0, and it is guarded by Any. Here
                     // claims.Sum totals the nominal sum column, for example 1500 plus 2500 gives
                     // 4000.
-                    sumByClaim = claims.Sum(x => x.sum);
+                    sumByClaim = claims.Sum(x => x.claim_sum);
                     // Only registry entries with at least one claim for this building are
                     // considered. sumByClaim is passed on but not read inside
                     // AddBuildersCreditorsForMembers.
@@ -313,7 +313,7 @@ namespace OBVEVO.Model.Assembly
             AddCoCreditorsToNotificationList(list, assemblyDate, creditorRegistryDS, manProcId);
             foreach (ContactDS.ContactRow row in contacts.Rows)
             {
-                if (!notifyMembers.Any(x => x.id == row.contact_id))
+                if (!notifyMembers.Any(x => x.Id == row.contact_id))
                 {
                     // Builder passes always call with isMeetingStart false. Unlike the general
                     // creditor pass, NotAllVote on the contact's own sum is not tested here; only
@@ -356,13 +356,13 @@ namespace OBVEVO.Model.Assembly
 
             foreach (var (reestrRow, indexReestrRow) in creditorRegistryDS.CreditorRegistry.Select((value, index) => (value, index)))
             {
-                var contactRows = creditors.Contact.Where(x => x.contact_id == reestrRow.creditor_id).ToList();
+                var contactRows = creditors.Contact.Where(x => x.contact_id == reestrRow.contact_id).ToList();
 
                 decimal? claimSum = null;
-                var claims = creditorRegistryDS.CreditorClaim.Where(x => x.creditor_registry_id == reestrRow.creditor_registry_id);
+                var claims = creditorRegistryDS.CreditorClaim.Where(x => x.registry_id == reestrRow.registry_id);
                 if (claims.Any())
                 {
-                    claimSum = claims.Sum(x => x.sum);
+                    claimSum = claims.Sum(x => x.claim_sum);
                     AddBuildersCreditorsForMembers(contactRows, creditorMembersForBuildings, statusPerson, manProcId, claimSum, creditorRegistryDS, assemblyDate);
                 }
             }
@@ -395,7 +395,7 @@ namespace OBVEVO.Model.Assembly
             AddCoCreditorsToNotificationList(list, assemblyDate, creditorRegistryDS, manProcId);
             foreach (var row in contactRows)
             {
-                if (!notifyMembers.Any((NotifyMember x) => x.id == row.contact_id))
+                if (!notifyMembers.Any((NotifyMember x) => x.Id == row.contact_id))
                 {
                     // The queue part is fixed at 100 for this per-building pass rather than taken
                     // from the caller.

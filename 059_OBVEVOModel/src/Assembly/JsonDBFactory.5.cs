@@ -31,7 +31,7 @@ namespace OBVEVO.Model.Assembly
             List<CreditorClaimRow> creditorClaimRows = CreditorRegistryDS.CreditorClaim.Where(row => !row.Ishas_updateNull()).ToList();
             foreach (ContactRow contactRow in currentContactRows)
             {
-                if (!members.Any(member => member.RegistryIdList.Contains(contactRow.contact_id)))
+                if (!members.Any(member => member.Id == contactRow.contact_id))
                 {
                     ClaimSum claimSum = GetBuilderCreditorRestSum(building_id, contactRow, currentDate, 100, CreditorRegistryDS);
 
@@ -112,7 +112,7 @@ namespace OBVEVO.Model.Assembly
             List<CreditorClaimRow> creditorClaimRows = CreditorRegistryDS.CreditorClaim.Where(row => !row.Ishas_updateNull()).ToList();
             foreach (ContactRow contactRow in tableContact.Rows)
             {
-                if (!members.Any(member => member.RegistryIdList.Contains(contactRow.contact_id)))
+                if (!members.Any(member => member.Id == contactRow.contact_id))
                 {
                     ClaimSum claimSum = CalculateCreditorRestSum(building_id, contactRow, assemblyDate, building_percent, CreditorRegistryDS, false);
 
@@ -228,10 +228,10 @@ namespace OBVEVO.Model.Assembly
             {
                 new TypedAddress { TypeName = "Адрес АУ", Address = BuildManagerWorkAddress(managerID) },
                 new TypedAddress { TypeName = "Адрес должника", Address = BuildDebtorAddress(debtorID) },
-                new TypedAddress { TypeName = String.Format("Адрес предыдущего {0}",  (assemblyType == AssemblyType.Committee ? "заседания" : "собрания"))   , Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.LastMeetingAddress) }  ,                
+                new TypedAddress { TypeName = String.Format("Адрес предыдущего {0}",  (assemblyType == AssemblyType.Committee ? "заседания" : "собрания"))   , Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.MeetingAddress) }  ,                
                 new TypedAddress { TypeName = "Адрес для корреспонденции", Address = LoadManagerCorAddress(managerID) },
-                new TypedAddress { TypeName = String.Format("Адрес ознакомления предыдущего {0}", (assemblyType == AssemblyType.Committee ? "заседания" : "собрания")), Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.TreatmentAddress) },
-                new TypedAddress { TypeName = String.Format("Адрес ознакомления с результатами предыдущего {0}", (assemblyType == AssemblyType.Committee ? "заседания" : "собрания")), Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.ResultAddress) }
+                new TypedAddress { TypeName = String.Format("Адрес ознакомления предыдущего {0}", (assemblyType == AssemblyType.Committee ? "заседания" : "собрания")), Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.AcquaintanceAddress) },
+                new TypedAddress { TypeName = String.Format("Адрес ознакомления с результатами предыдущего {0}", (assemblyType == AssemblyType.Committee ? "заседания" : "собрания")), Address =  LastMeetingAddress(manProcId, assemblyType, currentAssemblyDate, isEditAssembly, MeetingAddressType.ViewResultAddress) }
 
 
             };
@@ -395,11 +395,11 @@ namespace OBVEVO.Model.Assembly
                 string debtorInPadeje = string.Empty;
                 if (DeptorBO.IsPhysical(deptorRow))
                 {
-                    debtorInPadeje = DeclensionUtils.GetFullName(DebtorDeclension.GetNameDeclension(deptorRow), Padezh.Rod);
+                    debtorInPadeje = DeclensionUtils.GetFullName(DebtorDeclension.GetNameDeclension(deptorRow), Padezh.Genitive);
                 }
                 else
                 {
-                    debtorInPadeje = StringUtils.GetTextToPadezh(deptorRow.name, Padezh.Rod);
+                    debtorInPadeje = DeclensionUtils.GetTextToPadezh(deptorRow.name, Padezh.Genitive);
                 }
 
                 result.Nominative = deptorRow.name;

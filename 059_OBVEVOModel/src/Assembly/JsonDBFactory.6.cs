@@ -111,7 +111,7 @@ namespace OBVEVO.Model.Assembly {
                 Dictionary<Guid, Meeting> result = AssemblyBO.GetAssembliesByManProcID(manProcID).Assembly.ToDictionary(y => y.assembly_id,
                         y => new Meeting {
                             Date = y.assembly_date,
-                            Type = y.assembly_type,
+                            Type = y.type,
                             ManagerName = y.ManagerCityAbbr + " " + y.ManagerShortName,
                             City = y.city,
                             AuctionHouseId = new int?(),

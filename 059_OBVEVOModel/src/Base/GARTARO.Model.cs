@@ -143,7 +143,6 @@ namespace OBVEVO.Model.Auction
 	using OBVEVO.Data.BO;
 	using Logger=log4net.ILog;
     using Base;
-    using Morpher;
 
     public class AuctionAdapter : BaseAdapter
     {
@@ -273,7 +272,7 @@ namespace OBVEVO.Model.Auction
                     if (!item.item_sold) {
                         obj = GetObject(
                             item.ID.ToString(), item.DebitorName, "Дебиторская задолженность",
-                            item.IsDebtValueNull() ? 0 : item.DebtValue, item.DebitorName, item.DebitorAddress);
+                            item.IsDebtValueNull() ? 0 : (double)item.DebtValue, item.DebitorName, item.DebitorAddress);
                         lstObjectKM.Add(obj);
                     }
                 }
@@ -657,7 +656,6 @@ namespace OBVEVO.Model.Assembly {
 
 	using OBVEVO.Common;
 	using OBVEVO.Data;
-    using OBVEVO.Domain.AntimonopolyAgency;
     using OBVEVO.Domain.CreditorMeetings.Agenda;
 
     public class AgendItemModel

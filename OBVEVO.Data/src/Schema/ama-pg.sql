@@ -1864,3 +1864,12 @@ CREATE FUNCTION iif(condition boolean, if_true anyelement, if_false anyelement) 
 -- A worker's SNILS (032's WorkerDAO writes it beside WorkerBO's rows).
 ALTER TABLE Worker ADD COLUMN snils text;
 
+
+-- 059
+-- Creditor meetings (OBVEVO.Model.Assembly, JsonDBFactory): a claim's change waiting for the
+-- building creditors' meeting (has_update), a registry left out of the meeting's vote count
+-- (to_calculation), and the claim and joint-vote ids that the creditor lists compare as ids.
+ALTER TABLE CreditorClaim ADD COLUMN IF NOT EXISTS has_update boolean;
+ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS to_calculation boolean;
+ALTER TABLE CreditorClaim ALTER COLUMN claim_guid TYPE uuid USING claim_guid::uuid;
+ALTER TABLE CreditorClaim ALTER COLUMN votcommon_guid TYPE uuid USING votcommon_guid::uuid;

@@ -1,14 +1,10 @@
 using System;
 using OBVEVO.Data.BO;
 using OBVEVO.Model.Assembly.Interfaces;
-using OBVEVO.NameDeclension.Core;
 using OBVEVO.Domain.Debtor.DebtorData;
 using OBVEVO.Data.ManagerProcedure.Controllers;
-using OBVEVO.Data.ManagerProcedure.Controllers.AssemblyItems;
 using OBVEVO.Common;
-using OBVEVO.Domain.Creditor.CreditorData;
 using OBVEVO.Domain.Manager.ManagerData;
-using OBVEVO.Domain.Kit;
 
 namespace OBVEVO.Model.Assembly.JsonFactory
 {
@@ -54,7 +50,7 @@ namespace OBVEVO.Model.Assembly.JsonFactory
 
         private object GetManagerProcedure()
         {
-            return ManagerProcedureController.GetManagerProcedureInfo(ManagerProcedureID);
+            return ManagerProcedureBO.GetManagerProcedureInfo(ManagerProcedureID);
         }
     }
 }

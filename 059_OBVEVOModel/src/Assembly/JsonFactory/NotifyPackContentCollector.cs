@@ -1,14 +1,10 @@
 using System;
 using System.Collections.Generic;
-using OBVEVO.Common.Logging;
 using OBVEVO.Model.Assembly.Interfaces;
 using OBVEVO.Data.BO;
 using OBVEVO.Data.AssemblyDSTableAdapters;
 using System.Data.SqlClient;
 using OBVEVO.Data;
-using OBVEVO.Domain.Location;
-using OBVEVO.Data.LocationDSTableAdapters;
-using OBVEVO.Domain.Creditor.CreditorData;
 using OBVEVO.Data.ManagerProcedure.Controllers;
 using OBVEVO.Data.ManagerProcedure;
 using OBVEVO.Data.ManagerProcedureDSTableAdapters;

@@ -983,7 +983,7 @@ Partial Public Class ContactDS
                     ByVal fax As String,  _
                     ByVal firstname As String,  _
                     ByVal fulladdress As String,  _
-                    ByVal gender_sex As String,  _
+                    ByVal gender_sex As Boolean,  _
                     ByVal id_region As Integer,  _
                     ByVal id_region_postal As Integer,  _
                     ByVal inn As String,  _
@@ -999,11 +999,11 @@ Partial Public Class ContactDS
                     ByVal ogrn As String,  _
                     ByVal osn_city As String,  _
                     ByVal osn_ext_id As System.Guid,  _
-                    ByVal osn_guid As String,  _
-                    ByVal osn_is_advocate As String,  _
-                    ByVal osn_is_group_mng As String,  _
-                    ByVal osn_is_owner_ud As String,  _
-                    ByVal osn_is_part_owner As String,  _
+                    ByVal osn_guid As System.Guid,  _
+                    ByVal osn_is_advocate As Byte,  _
+                    ByVal osn_is_group_mng As Boolean,  _
+                    ByVal osn_is_owner_ud As Boolean,  _
+                    ByVal osn_is_part_owner As Boolean,  _
                     ByVal osn_rep_fio_name As String,  _
                     ByVal osn_rep_fio_name_g As String,  _
                     ByVal osn_rep_org_name As String,  _
@@ -1224,7 +1224,7 @@ Partial Public Class ContactDS
             Me.Columns.Add(Me.columnfirstname)
             Me.columnfulladdress = New System.Data.DataColumn("fulladdress", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnfulladdress)
-            Me.columngender_sex = New System.Data.DataColumn("gender_sex", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columngender_sex = New System.Data.DataColumn("gender_sex", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columngender_sex)
             Me.columnid_region = New System.Data.DataColumn("id_region", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnid_region)
@@ -1256,15 +1256,15 @@ Partial Public Class ContactDS
             Me.Columns.Add(Me.columnosn_city)
             Me.columnosn_ext_id = New System.Data.DataColumn("osn_ext_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnosn_ext_id)
-            Me.columnosn_guid = New System.Data.DataColumn("osn_guid", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnosn_guid = New System.Data.DataColumn("osn_guid", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnosn_guid)
-            Me.columnosn_is_advocate = New System.Data.DataColumn("osn_is_advocate", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnosn_is_advocate = New System.Data.DataColumn("osn_is_advocate", GetType(Byte), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnosn_is_advocate)
-            Me.columnosn_is_group_mng = New System.Data.DataColumn("osn_is_group_mng", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnosn_is_group_mng = New System.Data.DataColumn("osn_is_group_mng", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnosn_is_group_mng)
-            Me.columnosn_is_owner_ud = New System.Data.DataColumn("osn_is_owner_ud", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnosn_is_owner_ud = New System.Data.DataColumn("osn_is_owner_ud", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnosn_is_owner_ud)
-            Me.columnosn_is_part_owner = New System.Data.DataColumn("osn_is_part_owner", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnosn_is_part_owner = New System.Data.DataColumn("osn_is_part_owner", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnosn_is_part_owner)
             Me.columnosn_rep_fio_name = New System.Data.DataColumn("osn_rep_fio_name", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnosn_rep_fio_name)
@@ -1859,10 +1859,10 @@ Partial Public Class ContactDS
             End Set
         End Property
         
-        Public Property gender_sex() As String
+        Public Property gender_sex() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContact.gender_sexColumn),String)
+                    Return CType(Me(Me.tableContact.gender_sexColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2067,10 +2067,10 @@ Partial Public Class ContactDS
             End Set
         End Property
         
-        Public Property osn_guid() As String
+        Public Property osn_guid() As System.Guid
             Get
                 Try 
-                    Return CType(Me(Me.tableContact.osn_guidColumn),String)
+                    Return CType(Me(Me.tableContact.osn_guidColumn),System.Guid)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2080,10 +2080,10 @@ Partial Public Class ContactDS
             End Set
         End Property
         
-        Public Property osn_is_advocate() As String
+        Public Property osn_is_advocate() As Byte
             Get
                 Try 
-                    Return CType(Me(Me.tableContact.osn_is_advocateColumn),String)
+                    Return CType(Me(Me.tableContact.osn_is_advocateColumn),Byte)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2093,10 +2093,10 @@ Partial Public Class ContactDS
             End Set
         End Property
         
-        Public Property osn_is_group_mng() As String
+        Public Property osn_is_group_mng() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContact.osn_is_group_mngColumn),String)
+                    Return CType(Me(Me.tableContact.osn_is_group_mngColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2106,10 +2106,10 @@ Partial Public Class ContactDS
             End Set
         End Property
         
-        Public Property osn_is_owner_ud() As String
+        Public Property osn_is_owner_ud() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContact.osn_is_owner_udColumn),String)
+                    Return CType(Me(Me.tableContact.osn_is_owner_udColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2119,10 +2119,10 @@ Partial Public Class ContactDS
             End Set
         End Property
         
-        Public Property osn_is_part_owner() As String
+        Public Property osn_is_part_owner() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableContact.osn_is_part_ownerColumn),String)
+                    Return CType(Me(Me.tableContact.osn_is_part_ownerColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

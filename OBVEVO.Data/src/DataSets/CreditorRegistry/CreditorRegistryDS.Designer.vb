@@ -596,7 +596,7 @@ Partial Public Class CreditorRegistryDS
                     ByVal _name As String,  _
                     ByVal _queueString As String,  _
                     ByVal _registry_state As String,  _
-                    ByVal _selected_for_operation As String,  _
+                    ByVal _selected_for_operation As Boolean,  _
                     ByVal account As String,  _
                     ByVal address As String,  _
                     ByVal address_post As String,  _
@@ -696,7 +696,7 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.column_queueString)
             Me.column_registry_state = New System.Data.DataColumn("_registry_state", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.column_registry_state)
-            Me.column_selected_for_operation = New System.Data.DataColumn("_selected_for_operation", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.column_selected_for_operation = New System.Data.DataColumn("_selected_for_operation", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.column_selected_for_operation)
             Me.columnaccount = New System.Data.DataColumn("account", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnaccount)
@@ -900,10 +900,10 @@ Partial Public Class CreditorRegistryDS
             End Set
         End Property
         
-        Public Property _selected_for_operation() As String
+        Public Property _selected_for_operation() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableCreditorRegistry._selected_for_operationColumn),String)
+                    Return CType(Me(Me.tableCreditorRegistry._selected_for_operationColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -2398,7 +2398,7 @@ Partial Public Class CreditorRegistryDS
                     ByVal claim As String,  _
                     ByVal claim_date As Date,  _
                     ByVal claim_group_id As System.Guid,  _
-                    ByVal claim_guid As String,  _
+                    ByVal claim_guid As System.Guid,  _
                     ByVal claim_is_note_vote As Boolean,  _
                     ByVal claim_kdl_id As System.Guid,  _
                     ByVal claim_no As Integer,  _
@@ -2450,7 +2450,7 @@ Partial Public Class CreditorRegistryDS
                     ByVal stated_claim_amount As Decimal,  _
                     ByVal status As Integer,  _
                     ByVal transaction_id As System.Guid,  _
-                    ByVal votcommon_guid As String) As CreditorClaimRow
+                    ByVal votcommon_guid As System.Guid) As CreditorClaimRow
             Dim rowCreditorClaimRow As CreditorClaimRow = CType(Me.NewRow,CreditorClaimRow)
             rowCreditorClaimRow.ItemArray = New Object() {claim_id, _a_address, _building_name, _city, _confirmed_paid_percent, _confirmed_rest_percent, _confirmed_sum_paid, _confirmed_sum_rest, _contact_id, _creditor_no, _creditor_numbers, _exclude, _have_group_id, _inn, _is_hist, _name, _non_voting, _paid_percent, _part, _post_index, _queue, _queueString, _region1, _rest_percent, _review_sent, _sum_paid, _sum_rest, about_receiving, author, building_id, building_info, building_premise_info, building_rest, building_sum, canvote, casebook_doc_id, claim, claim_date, claim_group_id, claim_guid, claim_is_note_vote, claim_kdl_id, claim_no, claim_ref_id, claim_sum, comment, commitment, commitment_id, contact_id, credit_reg, creditor_bank_bik, creditor_bank_branch_name, creditor_bank_is_structured, creditor_bank_korrschet, creditor_bank_name, creditor_bank_requisites, creditor_bank_schet, creditor_claim_id, creditor_no, date_in, date_review_sent, datetime_added, dont_take_in_mass_repayment, exclude_date, exclude_reason, include, is_archive, is_claim_statement, is_denied, is_mortgaged_property, man_proc_team_id, manproc_id, next_id, note, number_line, part, perc_period, perc_rate, prev_group_id, prev_id, queue, reason, receipt_date, registry_id, rest_annuity_sum, review_sent, root_id, save_changed_date, stated_claim_amount, status, transaction_id, votcommon_guid}
             Me.Rows.Add(rowCreditorClaimRow)
@@ -2644,7 +2644,7 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.columnclaim_date)
             Me.columnclaim_group_id = New System.Data.DataColumn("claim_group_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnclaim_group_id)
-            Me.columnclaim_guid = New System.Data.DataColumn("claim_guid", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnclaim_guid = New System.Data.DataColumn("claim_guid", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnclaim_guid)
             Me.columnclaim_is_note_vote = New System.Data.DataColumn("claim_is_note_vote", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnclaim_is_note_vote)
@@ -2748,7 +2748,7 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.columnstatus)
             Me.columntransaction_id = New System.Data.DataColumn("transaction_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntransaction_id)
-            Me.columnvotcommon_guid = New System.Data.DataColumn("votcommon_guid", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnvotcommon_guid = New System.Data.DataColumn("votcommon_guid", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnvotcommon_guid)
             Me.Constraints.Add(New System.Data.UniqueConstraint("CreditorClaim_PK", New System.Data.DataColumn() {Me.columnclaim_id}, true))
             Me.columnclaim_id.AllowDBNull = false
@@ -3314,10 +3314,10 @@ Partial Public Class CreditorRegistryDS
             End Set
         End Property
         
-        Public Property claim_guid() As String
+        Public Property claim_guid() As System.Guid
             Get
                 Try 
-                    Return CType(Me(Me.tableCreditorClaim.claim_guidColumn),String)
+                    Return CType(Me(Me.tableCreditorClaim.claim_guidColumn),System.Guid)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -3990,10 +3990,10 @@ Partial Public Class CreditorRegistryDS
             End Set
         End Property
         
-        Public Property votcommon_guid() As String
+        Public Property votcommon_guid() As System.Guid
             Get
                 Try 
-                    Return CType(Me(Me.tableCreditorClaim.votcommon_guidColumn),String)
+                    Return CType(Me(Me.tableCreditorClaim.votcommon_guidColumn),System.Guid)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -207,5 +207,24 @@ namespace OBVEVO.Domain.CreditorMeetings
         /// </summary>
         [JsonProperty("повторноеСобрание")]
         public bool IsRepeatedMeeting { get; set; }
+
+        // A procedure's meeting as the list of all its meetings shows it (JsonDBFactory's
+        // GetProcedureAgendaFull); absent from the exchange format when not set.
+        [JsonProperty("дата", NullValueHandling = NullValueHandling.Ignore)]
+        public DateTime? Date { get; set; }
+        [JsonProperty("тип", NullValueHandling = NullValueHandling.Ignore)]
+        public int? Type { get; set; }
+        [JsonProperty("управляющий", NullValueHandling = NullValueHandling.Ignore)]
+        public string ManagerName { get; set; }
+        [JsonProperty("город", NullValueHandling = NullValueHandling.Ignore)]
+        public string City { get; set; }
+        [JsonProperty("idПлощадки", NullValueHandling = NullValueHandling.Ignore)]
+        public int? AuctionHouseId { get; set; }
+        [JsonProperty("адресПроведения", NullValueHandling = NullValueHandling.Ignore)]
+        public string AuctionAddress { get; set; }
+        [JsonProperty("индекс", NullValueHandling = NullValueHandling.Ignore)]
+        public string PostIndex { get; set; }
+        [JsonProperty("основание", NullValueHandling = NullValueHandling.Ignore)]
+        public string Base { get; set; }
     }
 }
