@@ -197,7 +197,7 @@ Public Class FormChangeProps
                             End If
                             Dim nAssemblyType As OBVEVO.Data.BO.AssemblyType = DocumentBO.GetAssemblyTypeByDocumentGroup(_gen.DocumentID)
                             Dim nAssemblyID As Guid = AssemblyBO.GetCurrentAssemblyID(_ManProcId, nAssemblyType)
-                            Dim items() As AssemblyBO.AgendaItem = (New Global.OBVEVO.Data.CS.CreditorMeeting.AssemblyDocService).GetAgendaArray(nAssemblyID, False)
+                            Dim items() As AssemblyBO.AgendaItem = (New Global.OBVEVO.Model.Assembly.AssemblyDocService).GetAgendaArray(nAssemblyID, False)
 
                             lstCustom.BeginUpdate()
                             If Not items Is Nothing Then

@@ -169,14 +169,14 @@ End Sub
         _log.ErrorFormat("{0}.{1} {2}", DataSource, DataName, i)
         ' Under test the message is still logged but no dialog is shown.
         If Not IsUnderTesting Then
-            Alert.Warning(Me, i)
+            OBVEVO.Common.Alert.Warning(Me, i)
         End If
     End Sub
 
     Private Sub DisplayError(ByVal ex As Exception)
         _log.Error(ex)
         If Not IsUnderTesting Then
-            Alert.ShowErrorBox(ex, Nothing)
+            OBVEVO.Common.Alert.ShowErrorBox(ex, Nothing)
         End If
     End Sub
 

@@ -1159,7 +1159,7 @@ Public Class MasterDialogs
                 Dim assemblyRow As AssemblyDS.AssemblyRow = AssemblyBO.GetCurrentAssembly(_ManProcId, meetingType)
                 Dim found As Boolean = False
                 If assemblyRow IsNot Nothing Then
-                    Dim adapter As New Global.OBVEVO.Data.CS.CreditorMeeting.AssemblyAdapter(assemblyRow.assembly_id)
+                    Dim adapter As New Global.OBVEVO.Model.Assembly.AssemblyAdapter(assemblyRow.assembly_id)
                     For Each repr As AssemblyRepresentativeDS.AssemblyRepresentativeRow In adapter.Участники.AssemblyRepresentative
                         If CType(selectedId, Guid) = repr.repr_id Then
                             propRow.value = repr.name
@@ -1194,7 +1194,7 @@ Public Class MasterDialogs
     Private Sub ProcessAgendaList(ByVal selectedId As Object, ByVal selectedIds As ICollection, ByRef Props As InternalDS.PropsDataTable, ByVal rowID As Integer, ByVal type As String)
         Dim meetingType As AssemblyType = DocumentBO.GetAssemblyTypeByDocumentGroup(_gen.DocumentID)
         Dim assemblyId As Guid = AssemblyBO.GetCurrentAssemblyID(_ManProcId, meetingType)
-        Dim agenda As AssemblyBO.AgendaItem() = New Global.OBVEVO.Data.CS.CreditorMeeting.AssemblyDocService().GetAgendaArray(assemblyId, False)
+        Dim agenda As AssemblyBO.AgendaItem() = New Global.OBVEVO.Model.Assembly.AssemblyDocService().GetAgendaArray(assemblyId, False)
         Dim documentDs As DocumentDS = DocumentBO.GetByName(CType(_gen.UserDocument, DocumentMetaInfo).Name)
         Dim documentId As Guid = Guid.Empty
         If documentDs.Document.Count > 0 Then

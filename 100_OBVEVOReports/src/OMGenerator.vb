@@ -332,10 +332,10 @@ Public Class OMGenerator
                 ' with the buildings type. With no group row, assembly_type keeps its default zero
                 ' value.
                 If Data.BO.DocumentGroupBO.DocumentsOnCommCreditors.Contains(doc_group_value.documentgroup_id) Then
-                    assembly_type = Data.BO.AssemblyType.CreditorsCommitteMeeting
+                    assembly_type = Data.BO.AssemblyType.Committee
                 End If
-                If Data.BO.DocumentGroupBO.DocumentOnAssembly.Contains(doc_group_value.documentgroup_id) Then assembly_type = Data.BO.AssemblyType.CreditorsMeeting
-                If Data.BO.DocumentGroupBO.DocumentsOnBuildings.Contains(doc_group_value.documentgroup_id) Then assembly_type = Data.BO.AssemblyType.BuildingCreditorsMeeting
+                If Data.BO.DocumentGroupBO.DocumentOnAssembly.Contains(doc_group_value.documentgroup_id) Then assembly_type = Data.BO.AssemblyType.Creditors
+                If Data.BO.DocumentGroupBO.DocumentsOnBuildings.Contains(doc_group_value.documentgroup_id) Then assembly_type = Data.BO.AssemblyType.BuilderCreditors
             End If
             Dim assemblyds As Data.AssemblyDS = Data.BO.AssemblyBO.GetByManProcIDByType(man_proc_obj.manproc_id, assembly_type)
 
@@ -343,7 +343,7 @@ Public Class OMGenerator
                 Dim assembly_id As Guid = Guid.Empty
                 ' A committee meeting is matched by comm_assembly_id and every other type by
                 ' assembly_id. If no fetched row matches, Guid.Empty is passed on.
-                If assembly_type.Equals(Data.BO.AssemblyType.CreditorsCommitteMeeting) Then
+                If assembly_type.Equals(Data.BO.AssemblyType.Committee) Then
                     If Not man_proc_obj.Iscomm_assembly_idNull Then
                         Dim assembly_row As Data.AssemblyDS.AssemblyRow = _
                             assemblyds.Assembly.FirstOrDefault(Function(x) x.assembly_id = man_proc_obj.comm_assembly_id)
@@ -361,7 +361,7 @@ Public Class OMGenerator
                     End If
                 End If
 
-                Dim agendaArr() As Data.BO.AssemblyBO.AgendaItem = New Global.OBVEVO.Data.CS.CreditorMeeting.AssemblyDocService().GetAgendaArray(assembly_id, False)
+                Dim agendaArr() As Data.BO.AssemblyBO.AgendaItem = New Global.OBVEVO.Model.Assembly.AssemblyDocService().GetAgendaArray(assembly_id, False)
 
                 If Not agendaArr Is Nothing Then
                     Dim i_ As Int64 = 1

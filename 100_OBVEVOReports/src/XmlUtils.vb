@@ -160,6 +160,18 @@ Public Module XmlUtils
     End Function
 
     ''' <summary>
+    '''     A new param element of the document, named as NewParamNode names it, holding the value
+    '''     as plain text (a value with markup characters is kept as it is, not parsed).
+    ''' </summary>
+    Friend Function GetElementWithTextNode(ByVal xmldom As XmlDocument, ByVal name As String, ByVal value As String) As XmlNode
+        Dim result As XmlElement = xmldom.CreateElement(name.Replace(".", "_dot_"))
+        result.Attributes.Append(xmldom.CreateAttribute("name"))
+        result.Attributes("name").InnerText = name
+        result.InnerText = value
+        Return result
+    End Function
+
+    ''' <summary>
     '''     Вставляет в заданный XML-документ новый элемент с заданным именем и значением,
     '''     заключаемым в секцию <![CDATA[...]]>.
     '''     Все точки "." будут заменены на "_dot_".

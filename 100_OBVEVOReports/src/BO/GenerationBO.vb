@@ -11,8 +11,8 @@ Imports OBVEVO.Data
 Imports OBVEVO.FM
 Imports System.Text.RegularExpressions
 Imports OBVEVO.Domain.CreditorMeetings
-Imports OBVEVO.Data.CS.CreditorMeeting
-Imports OBVEVO.Data.CS.CreditorMeeting.[Interface]
+Imports OBVEVO.Model.Assembly
+Imports OBVEVO.Model.Assembly.Interfaces
 Imports log4net
 
 Namespace BO
@@ -595,7 +595,7 @@ Namespace BO
             ByRef list_params As ArrayList, _
             ByRef agendaParticipants As Dictionary(Of Guid, List(Of String)), _
             Optional ByVal isOnlyAgenda As Boolean = False, _
-            Optional ByVal participantList As List(Of AssemblyParticipant) = Nothing)
+            Optional ByVal participantList As List(Of OBVEVO.Model.Assembly.AssemblyParticipant) = Nothing)
 
             For Each ctr In contacts
                 Dim consultant_id As Guid = CType(ctr, Guid)

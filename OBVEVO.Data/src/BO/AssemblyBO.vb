@@ -46,6 +46,10 @@ Namespace BO
         ОрганПоКонтролю = 8
         <CodeAndDescription("Иной", "Иной")>
         Иной = 9
+        <CodeAndDescription("Председатель комитета кредиторов", "Председатель комитета кредиторов")>
+        CM_Chairman = 10
+        <CodeAndDescription("Член комитета кредиторов", "Член комитета кредиторов")>
+        CM_Member = 11
     End Enum
 
     ''' <summary>

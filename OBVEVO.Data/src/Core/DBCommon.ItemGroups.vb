@@ -77,6 +77,30 @@ Partial Module DBCommon
         mcPretensions = 30
         <CodeAndDescription("mcTransactionsCourt", "Сделки, оспариваемые в суде"), EnumGuid("{00000020-0000-0000-0000-000000000000}")>
         mcTransactionsCourt = 31
+        ''' <summary>
+        ''' The groups the document props dialog (FormChangeProps) offers or leaves out for the
+        ''' item-group variables: the rights of long-term lease, the project's other items, and the
+        ''' receivables by kind with the creditors' demands and the estate's composition; no system
+        ''' row stands for them in the schema.
+        ''' </summary>
+        <CodeAndDescription("LongTermLeaseholdOther", "Права долгосрочной аренды, прочие"), EnumGuid("{00000021-0000-0000-0000-000000000000}")>
+        LongTermLeaseholdOther = 32
+        <CodeAndDescription("ProjectOther", "Прочее"), EnumGuid("{00000022-0000-0000-0000-000000000000}")>
+        ProjectOther = 33
+        <CodeAndDescription("Current", "Текущая"), EnumGuid("{00000023-0000-0000-0000-000000000000}")>
+        Current = 34
+        <CodeAndDescription("CurrentSuspect", "Текущая, сомнительная"), EnumGuid("{00000024-0000-0000-0000-000000000000}")>
+        CurrentSuspect = 35
+        <CodeAndDescription("Suspect", "Сомнительная"), EnumGuid("{00000025-0000-0000-0000-000000000000}")>
+        Suspect = 36
+        <CodeAndDescription("Obviously", "Безнадежная"), EnumGuid("{00000026-0000-0000-0000-000000000000}")>
+        Obviously = 37
+        <CodeAndDescription("Doubtful", "Спорная"), EnumGuid("{00000027-0000-0000-0000-000000000000}")>
+        Doubtful = 38
+        <CodeAndDescription("CreditorDemand", "Требования кредиторов"), EnumGuid("{00000028-0000-0000-0000-000000000000}")>
+        CreditorDemand = 39
+        <CodeAndDescription("ConcursItemSost", "Состав конкурсной массы"), EnumGuid("{00000029-0000-0000-0000-000000000000}")>
+        ConcursItemSost = 40
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
