@@ -658,6 +658,7 @@ Partial Public Class AssemblyDS
         
         Public Property absent_params() As String
             Get
+                If Me.IsNull(Me.tableAssembly.absent_paramsColumn) Then Return String.Empty
                 Try 
                     Return CType(Me(Me.tableAssembly.absent_paramsColumn),String)
                 Catch e As System.InvalidCastException
@@ -931,6 +932,7 @@ Partial Public Class AssemblyDS
         
         Public Property json() As String
             Get
+                If Me.IsNull(Me.tableAssembly.jsonColumn) Then Return String.Empty
                 Try 
                     Return CType(Me(Me.tableAssembly.jsonColumn),String)
                 Catch e As System.InvalidCastException

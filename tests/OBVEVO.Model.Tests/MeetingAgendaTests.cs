@@ -1,0 +1,110 @@
+using System;
+using System.IO;
+using System.Linq;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
+using Npgsql;
+using OBVEVO.Data;
+using OBVEVO.Data.BO;
+using OBVEVO.Domain.CreditorMeetings;
+using OBVEVO.Domain.CreditorMeetings.Agenda;
+using OBVEVO.Model.Assembly;
+using Xunit;
+
+namespace OBVEVO.Model.Tests
+{
+    /// <summary>
+    /// A creditors' meeting of a procedure in a database made from Schema/ama-pg.sql (server from
+    /// AMA_TEST_PGHOST/PORT/USER/PASSWORD, defaults localhost/5432/postgres/postgres; one new
+    /// database per test, dropped afterwards).
+    /// </summary>
+    public class MeetingAgendaTests : IDisposable
+    {
+        private readonly string _database = "ama_test_" + Guid.NewGuid().ToString("N");
+        private readonly Guid _manProcId = Guid.NewGuid();
+        private readonly Guid _managerId = Guid.NewGuid();
+
+        private static string Env(string name, string defaultValue)
+        {
+            var value = Environment.GetEnvironmentVariable(name);
+            return string.IsNullOrEmpty(value) ? defaultValue : value;
+        }
+
+        private static string ConnectionString(string database) => new NpgsqlConnectionStringBuilder
+        {
+            Host = Env("AMA_TEST_PGHOST", "localhost"), Port = int.Parse(Env("AMA_TEST_PGPORT", "5432")),
+            Username = Env("AMA_TEST_PGUSER", "postgres"), Password = Env("AMA_TEST_PGPASSWORD", "postgres"),
+            Database = database, Pooling = false
+        }.ToString();
+
+        private static void Execute(NpgsqlConnection connection, string sql, params object[] values)
+        {
+            using (var command = new NpgsqlCommand(sql, connection))
+            {
+                for (int i = 0; i < values.Length; i++) command.Parameters.AddWithValue("p" + i, values[i]);
+                command.ExecuteNonQuery();
+            }
+        }
+
+        public MeetingAgendaTests()
+        {
+            using (var server = new NpgsqlConnection(ConnectionString("postgres")))
+            {
+                server.Open();
+                Execute(server, "CREATE DATABASE " + _database);
+            }
+            var connection = new NpgsqlConnection(ConnectionString(_database));
+            connection.Open();
+            DB.g_Connection = connection;
+            Execute(connection, File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")));
+            var deptorId = Guid.NewGuid();
+            Execute(connection, "INSERT INTO Deptor (deptor_id, name) VALUES (@p0, @p1)", deptorId, "ООО \"Ромашка\"");
+            Execute(connection, "INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, closed) VALUES (@p0, @p1, @p2, @p3, false)",
+                _manProcId, _managerId, DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), deptorId);
+        }
+
+        public void Dispose()
+        {
+            DB.CloseDatabaseConnection();
+            using (var server = new NpgsqlConnection(ConnectionString("postgres")))
+            {
+                server.Open();
+                Execute(server, "DROP DATABASE IF EXISTS " + _database + " WITH (FORCE)");
+            }
+        }
+
+        [Fact]
+        public void AMeetingsAgendaGoesFromItsStoredJsonToTheDocumentsAndTheAgendaOfTheProcedures()
+        {
+            var meeting = new Meeting
+            {
+                Id = Guid.NewGuid(),
+                MeetingDate = new DateTime(2024, 3, 1, 10, 0, 0),
+                Status = new MeetingStatus { IsScheduled = true },
+                Questions = new SortedQuestions
+                {
+                    MainQuestions = new[] { new Question { Title = "Отчет конкурсного управляющего" }, new Question { Title = "Выбор реестродержателя" } },
+                    AdditionalQuestions = new Question[0],
+                    Suggestions = new Question[0]
+                }
+            };
+            var adapter = new AssemblyAdapter { ManProcId = _manProcId, Type = AssemblyType.Creditors };
+            adapter.Json = JsonConvert.SerializeObject(meeting, JsonDBFactory.JsonDateSettings);
+            Assert.Equal(meeting.Id, adapter.CreateToDB().assembly_id);
+
+            var agenda = new AssemblyDocService().GetAgendaArray(meeting.Id);
+            Assert.Equal(new[] { "Отчет конкурсного управляющего", "Выбор реестродержателя" }, agenda.Select(a => a.Title));
+            Assert.Equal(new[] { "1", "2" }, agenda.Select(a => a.Number));
+
+            var procedures = JObject.Parse(JsonDBFactory.GetProceduresAgenda(_managerId, AssemblyType.Creditors, _manProcId));
+            Assert.Contains("Выбор реестродержателя", procedures.ToString());
+            Assert.True((bool)procedures[_manProcId.ToString()]["текущая"]);
+
+            Execute((NpgsqlConnection)DB.g_Connection, "UPDATE Assembly SET post_index = '101000' WHERE assembly_id = @p0", meeting.Id);
+            var meetings = JObject.Parse(JsonDBFactory.GetProcedureAgendaFull(_manProcId));
+            Assert.Equal(new DateTime(2024, 3, 1, 10, 0, 0), (DateTime)meetings[meeting.Id.ToString()]["дата"]);
+            Assert.Equal("-", (string)meetings[meeting.Id.ToString()]["основание"]);
+            Assert.Equal("101000", (string)meetings[meeting.Id.ToString()]["индекс"]);
+        }
+    }
+}
