@@ -128,4 +128,19 @@ Public Class GenerationTests
         Assert.Equal("________________", address.Value)
     End Sub
 
+    <Fact>
+    Public Sub GenerationBOStoresTheGeneratedDocumentInTheArchiveOfTheCase()
+        Dim gen = NewGenerator()
+        gen.PrepareParameters(_documentId)
+
+        Dim archived = BO.GenerationBO.GenerateDocument(Guid.Empty, _documentId, gen, New Date(2024, 5, 1), gen.Params, False, Guid.Empty)
+
+        Assert.True(archived.HasValue AndAlso archived.Value <> Guid.Empty)
+        Dim row = Data.BO.DocumentArchiveBO.GetByID(archived.Value).DocumentArchive.Single()
+        Assert.Equal(_manProcId, row.manproc_id)
+        Assert.Equal("Справка", row.document_name)
+        Assert.True(row.zipped_data)
+        Assert.Contains("Справка о должнике ООО ""Ромашка""", Encoding.UTF8.GetString(ZippedData.Extract(row.document)))
+    End Sub
+
 End Class

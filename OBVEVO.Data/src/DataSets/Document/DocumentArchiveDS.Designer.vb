@@ -352,7 +352,7 @@ Partial Public Class DocumentArchiveDS
             Me.Columns.Add(Me.columnd_name)
             Me.columndate_created = New System.Data.DataColumn("date_created", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndate_created)
-            Me.columndocument = New System.Data.DataColumn("document", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columndocument = New System.Data.DataColumn("document", GetType(Byte()), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndocument)
             Me.columndocument_id = New System.Data.DataColumn("document_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndocument_id)
@@ -360,7 +360,7 @@ Partial Public Class DocumentArchiveDS
             Me.Columns.Add(Me.columndocument_name)
             Me.columnid = New System.Data.DataColumn("id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnid)
-            Me.columnlast_updated = New System.Data.DataColumn("last_updated", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnlast_updated = New System.Data.DataColumn("last_updated", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnlast_updated)
             Me.columnmanproc_id = New System.Data.DataColumn("manproc_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnmanproc_id)
@@ -368,7 +368,7 @@ Partial Public Class DocumentArchiveDS
             Me.Columns.Add(Me.columnrow_id)
             Me.columntype = New System.Data.DataColumn("type", GetType(Short), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntype)
-            Me.columnzipped_data = New System.Data.DataColumn("zipped_data", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnzipped_data = New System.Data.DataColumn("zipped_data", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnzipped_data)
         End Sub
         
