@@ -143,4 +143,19 @@ Public Class GenerationTests
         Assert.Contains("Справка о должнике ООО ""Ромашка""", Encoding.UTF8.GetString(ZippedData.Extract(row.document)))
     End Sub
 
+    <Fact>
+    Public Sub ActionReportCarriesTheAgendaOfTheCurrentMeeting()
+        Dim meetingId = Guid.NewGuid()
+        Dim json = "{""idСобрания"":""" & meetingId.ToString() & """,""статусСобрания"":{""собраниеПроведено"":true},""вопросы"":{""основныеВопросы"":[" &
+            "{""названиеВопроса"":""Отчет конкурсного управляющего"",""принятоеРешение"":""Принять к сведению""}],""дополнительныеВопросы"":[],""заявки"":[]}}"
+        Execute(_database, "INSERT INTO Assembly (assembly_id, manproc_id, type, assembly_date, json) VALUES (@p0, @p1, 0, @p2, @p3)", meetingId, _manProcId, New Date(2024, 3, 1), json)
+        Execute(_database, "UPDATE ManagerProcedure SET assembly_id = @p0, assembly_date = @p1 WHERE manproc_id = @p2", meetingId, New Date(2024, 3, 1), _manProcId)
+
+        Dim report = OMGenerator.CreateActionReportXml(_manProcId, Guid.Empty, Guid.Empty)
+
+        Dim agenda = report.SelectSingleNode("/parameters/preconstructed_dot_agenda_items[@name='preconstructed.agenda_items']").InnerText
+        Assert.Contains("1. Отчет конкурсного управляющего", agenda)
+        Assert.Contains("Решение: Принять к сведению", agenda)
+    End Sub
+
 End Class

@@ -2058,6 +2058,7 @@ Partial Public Class DeptorDS
         
         Public Property previous_fio_list() As String
             Get
+                If Me.IsNull(Me.tableDeptor.previous_fio_listColumn) Then Return String.Empty
                 Try 
                     Return CType(Me(Me.tableDeptor.previous_fio_listColumn),String)
                 Catch e As System.InvalidCastException
