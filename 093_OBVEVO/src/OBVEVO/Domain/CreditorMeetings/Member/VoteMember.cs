@@ -16,46 +16,46 @@ namespace OBVEVO.Domain.CreditorMeetings.Member
         public bool IsPerson { set; get; }
 
         // The contact's card as the lookup of meeting participants shows it (ContactDS columns of
-        // the same names); the creditor-change window reads them back.
-        public bool EditMode { set; get; }
-        public bool IgnoreMeetingState { set; get; }
-        public string ContactName { set; get; }
-        public string TypePerson { set; get; }
-        public bool IsLiveWell { set; get; }
-        public string UseOrgName { set; get; }
-        public DateTime? BornDate { set; get; }
-        public bool? GenderSex { set; get; }
-        public string LegalAdress { set; get; }
-        public string ActualAdress { set; get; }
-        public string PostAdress { set; get; }
-        public string BankRekv { set; get; }
-        public string PassportName { set; get; }
-        public string PassportSeries { set; get; }
-        public string PassportNumber { set; get; }
-        public DateTime? PassportDate { set; get; }
-        public string PassportCodeDivision { set; get; }
-        public string PassportIssued { set; get; }
-        public string VotMeeting { set; get; }
-        public string VotRealEmail { set; get; }
-        public string VotRepr { set; get; }
-        public string VotReprName { set; get; }
-        public string VotReprLink { set; get; }
-        public string VotInn { set; get; }
-        public string VotSnils { set; get; }
-        public string VotOgrn { set; get; }
-        public Guid? OsnExtId { set; get; }
-        public string OsnRepresentitiveName { set; get; }
-        public string OsnRepresentitiveNameG { set; get; }
-        public bool? OsnIsGroupManagement { set; get; }
-        public bool? OsnIsOwnerUd { set; get; }
-        public bool? OsnIsPartOwner { set; get; }
-        public string OsnReprLink { set; get; }
-        public string OsnRepresentitiveOrgName { set; get; }
-        public string OsnRepresentivePhone { set; get; }
-        public string OsnRepresentiveEmail { set; get; }
-        public byte? OsnIsAdvocate { set; get; }
-        public string OsnCity { set; get; }
-        public Guid? OsnGuid { set; get; }
+        // the same names); the creditor-change window reads them back. Left out of the JSON while unset.
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool EditMode { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool IgnoreMeetingState { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string ContactName { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string TypePerson { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool IsLiveWell { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string UseOrgName { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public DateTime? BornDate { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool? GenderSex { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string LegalAdress { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string ActualAdress { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string PostAdress { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string BankRekv { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string PassportName { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string PassportSeries { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string PassportNumber { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public DateTime? PassportDate { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string PassportCodeDivision { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string PassportIssued { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string VotMeeting { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string VotRealEmail { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string VotRepr { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string VotReprName { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string VotReprLink { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string VotInn { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string VotSnils { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string VotOgrn { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public Guid? OsnExtId { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string OsnRepresentitiveName { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string OsnRepresentitiveNameG { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool? OsnIsGroupManagement { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool? OsnIsOwnerUd { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public bool? OsnIsPartOwner { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string OsnReprLink { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string OsnRepresentitiveOrgName { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string OsnRepresentivePhone { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string OsnRepresentiveEmail { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public byte? OsnIsAdvocate { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public string OsnCity { set; get; }
+        [JsonProperty(DefaultValueHandling = DefaultValueHandling.Ignore)] public Guid? OsnGuid { set; get; }
 
         /// <summary>
         /// Each new VoteMember starts as a natural person; a payload without физЛицо keeps this
