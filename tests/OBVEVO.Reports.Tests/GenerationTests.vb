@@ -1,9 +1,11 @@
 Imports System.IO
 Imports System.Text
+Imports DocumentFormat.OpenXml.Packaging
 Imports Npgsql
 Imports OBVEVO.Common
 Imports OBVEVO.Data
 Imports OBVEVO.Reports
+Imports W = DocumentFormat.OpenXml.Wordprocessing
 
 ''' <summary>
 ''' A case in a database made from Schema/ama-pg.sql (server from AMA_TEST_PGHOST/PORT/USER/PASSWORD,
@@ -156,6 +158,29 @@ Public Class GenerationTests
         Dim agenda = report.SelectSingleNode("/parameters/preconstructed_dot_agenda_items[@name='preconstructed.agenda_items']").InnerText
         Assert.Contains("1. Отчет конкурсного управляющего", agenda)
         Assert.Contains("Решение: Принять к сведению", agenda)
+    End Sub
+
+    <Fact>
+    Public Sub GenerationBOStoresAWordDocumentMadeThroughWord()
+        Dim letterId = Util.ConvertLongToGuid(900003)
+        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, @p1, @p2, @p3, 1, false, false)", letterId, "Письмо", "pismo.doc", "word")
+        Dim templates = Path.Combine(AppContext.BaseDirectory, "Templates")
+        Directory.CreateDirectory(templates)
+        Using package = WordprocessingDocument.Create(Path.Combine(templates, "pismo.doc"), DocumentFormat.OpenXml.WordprocessingDocumentType.Document)
+            package.AddMainDocumentPart().Document = New W.Document(New W.Body(New W.Paragraph(New W.Run(New W.Text("Письмо о ходе процедуры")))))
+        End Using
+        Dim gen As New DocumentGenerator(letterId, _manProcId, _managerId, _procedureId, _deptorId, Guid.Empty, Guid.Empty, False, False)
+        gen.PrepareParameters(letterId)
+        CS.ReportLib.Config.TheInstance.SilenceMode = True
+        CS.ReportLib.Config.TheInstance.TmpDir = _appData
+
+        Dim archived = BO.GenerationBO.GenerateDocument(Guid.Empty, letterId, gen, New Date(2024, 5, 1), gen.Params, False, Guid.Empty)
+
+        Assert.True(archived.HasValue AndAlso archived.Value <> Guid.Empty)
+        Dim row = Data.BO.DocumentArchiveBO.GetByID(archived.Value).DocumentArchive.Single()
+        Using stored As New MemoryStream(ZippedData.Extract(row.document)), package = WordprocessingDocument.Open(stored, False)
+            Assert.Equal("Письмо о ходе процедуры", package.MainDocumentPart.Document.Body.InnerText)
+        End Using
     End Sub
 
 End Class
