@@ -1875,3 +1875,11 @@ CREATE TABLE FilterStorage (
 ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_type integer;
 -- The date the program closed a procedure (032's deleted-procedures list beside gartaro_procedure_switch_date)
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS gartaro_procedure_close_date timestamp;
+-- 059
+-- Creditor meetings (OBVEVO.Model.Assembly, JsonDBFactory): a claim's change waiting for the
+-- building creditors' meeting (has_update), a registry left out of the meeting's vote count
+-- (to_calculation), and the claim and joint-vote ids that the creditor lists compare as ids.
+ALTER TABLE CreditorClaim ADD COLUMN IF NOT EXISTS has_update boolean;
+ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS to_calculation boolean;
+ALTER TABLE CreditorClaim ALTER COLUMN claim_guid TYPE uuid USING claim_guid::uuid;
+ALTER TABLE CreditorClaim ALTER COLUMN votcommon_guid TYPE uuid USING votcommon_guid::uuid;
