@@ -664,7 +664,8 @@ namespace AMAOfficeAddinInstaller
         {
             // Matches by substring and in lower case, so any process whose name contains "winword"
             // counts as Word.
-            return Process.GetProcesses().FirstOrDefault(p => p.ProcessName.ToLower().Contains("winword")) != null;
+            // Mono reads a process's name when asked, and a process that ended after the listing has none.
+            return Process.GetProcesses().FirstOrDefault(p => { try { return p.ProcessName.ToLower().Contains("winword"); } catch (InvalidOperationException) { return false; } }) != null;
         }
 
         /// <summary>
