@@ -24,10 +24,10 @@ Namespace AppointmentDescriptions
             End If
 
             Select Case appointment.Type
-                Case GARTARO.Domain.AppointmentType.Tender
+                Case GARTARO.Domain.AppointmentType.EfrsbTrade
                     result = BuildTradeText(appointment, debtor)
 
-                Case GARTARO.Domain.AppointmentType.meetcredito, GARTARO.Domain.AppointmentType.meetworker, GARTARO.Domain.AppointmentType.meetdolschik, GARTARO.Domain.AppointmentType.Commitcredito
+                Case GARTARO.Domain.AppointmentType.EfrsbCreditorMeeting, GARTARO.Domain.AppointmentType.EfrsbWorkerMeeting, GARTARO.Domain.AppointmentType.EfrsbParticipantsBuildingMeeting, GARTARO.Domain.AppointmentType.EfrsbCommitteeMeeting
                     result = BuildMeetingText(appointment, debtor)
 
                 Case Else
@@ -61,21 +61,21 @@ Namespace AppointmentDescriptions
             ' There is no Case Else; only the four types routed here by GetAppointmentText reach
             ' this point.
             Select Case appointment.Type
-                Case GARTARO.Domain.AppointmentType.meetcredito
+                Case GARTARO.Domain.AppointmentType.EfrsbCreditorMeeting
                     If meeting.IsAbsentForm Then
                         builder.AppendLine("Заочное собрание кредиторов по процедуре")
                     Else
                         builder.AppendLine("Собрание кредиторов по процедуре")
                     End If
-                Case GARTARO.Domain.AppointmentType.Commitcredito
+                Case GARTARO.Domain.AppointmentType.EfrsbCommitteeMeeting
                     builder.AppendLine("Комитет кредиторов по процедуре")
-                Case GARTARO.Domain.AppointmentType.meetworker
+                Case GARTARO.Domain.AppointmentType.EfrsbWorkerMeeting
                     If meeting.IsAbsentForm Then
                         builder.AppendLine("Заочное собрание работников и бывших работников по процедуре")
                     Else
                         builder.AppendLine("Собрание работников и бывших работников по процедуре")
                     End If
-                Case GARTARO.Domain.AppointmentType.meetdolschik
+                Case GARTARO.Domain.AppointmentType.EfrsbParticipantsBuildingMeeting
                     builder.AppendLine("Собрание участников строительства (дольщиков) по процедуре")
             End Select
 

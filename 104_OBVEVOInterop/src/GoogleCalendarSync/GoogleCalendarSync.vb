@@ -230,7 +230,7 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
                             ' accepts.
                             Select Case CType(app.Type, AppointmentType)
 
-                                Case AppointmentType.Meeting
+                                Case AppointmentType.Action
                                     prop.CreatedBy = "ama"
                                     prop.EventKind = "М"
                                 Case Else
@@ -285,7 +285,7 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
                 End If
             End If
 
-            Dim appType As AppointmentType = AppointmentType.None
+            Dim appType As AppointmentType = AppointmentType.Custom
 
             Dim eventKind As String = String.Empty
             If dtEventProp IsNot Nothing AndAlso Not String.IsNullOrEmpty(dtEventProp.EventKind) Then
@@ -296,24 +296,24 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
             ' kind maps to None, which matches an appointment of any type.
             Select Case eventKind
                 Case "СК"
-                    appType = AppointmentType.MeetingByOil
+                    appType = AppointmentType.EfrsbCreditorMeeting
                 Case "КК"
-                    appType = AppointmentType.MeetingByCreditor
+                    appType = AppointmentType.EfrsbCommitteeMeeting
                 Case "СР"
-                    appType = AppointmentType.MeetingByRegister
+                    appType = AppointmentType.EfrsbWorkerMeeting
                 Case "СД"
-                    appType = AppointmentType.MeetingByProcedure
+                    appType = AppointmentType.EfrsbParticipantsBuildingMeeting
                 Case "Т"
-                    appType = AppointmentType.TradeByAuear
+                    appType = AppointmentType.EfrsbTrade
                 Case "М"
-                    appType = AppointmentType.Meeting
+                    appType = AppointmentType.Action
                 Case Else
-                    appType = AppointmentType.None
+                    appType = AppointmentType.Custom
             End Select
 
             Dim intAppType As Integer = appType
-            Dim noneType As Integer = AppointmentType.None
-            Dim meetingType As Integer = AppointmentType.Meeting
+            Dim noneType As Integer = AppointmentType.Custom
+            Dim meetingType As Integer = AppointmentType.Action
             For Each exstApp As Appointment In allDbApp
                 ' Only appointments not yet linked to Google are candidates, so an appointment
                 ' already tied to an event is never matched twice.
@@ -490,7 +490,7 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
             If app Is Nothing Then
                 app = New Appointment()
                 app.AuthorID = _user.user_id
-                app.TaskStatus = CInt(TaskStatusEnum.Open)
+                app.TaskStatus = CInt(TaskStatus.Opened)
             End If
 
             app.GoogleEventId = gEvent.iCalUID
@@ -552,28 +552,28 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
                 End If
 
                 Select Case app.Type
-                    Case AppointmentType.Meeting
+                    Case AppointmentType.Action
                         prop.EventKind = "М"
                         prop.EventSource = AmaSource
-                    Case AppointmentType.TradeByAuear
+                    Case AppointmentType.EfrsbTrade
                         prop.EventKind = "Т"
                         prop.EventSource = EfrsbSource
                         ' RefID is converted to an integer because the registry lookups are keyed
                         ' by integer ids.
                         FillTradeProperties(prop, OBVEVO.Common.Util.ConvertGuidToInt(app.RefID))
-                    Case AppointmentType.MeetingByOil
+                    Case AppointmentType.EfrsbCreditorMeeting
                         prop.EventKind = "СК"
                         prop.EventSource = EfrsbSource
                         FillMeetingProperties(prop, OBVEVO.Common.Util.ConvertGuidToInt(app.RefID))
-                    Case AppointmentType.MeetingByCreditor
+                    Case AppointmentType.EfrsbCommitteeMeeting
                         prop.EventKind = "КК"
                         prop.EventSource = EfrsbSource
                         FillMeetingProperties(prop, OBVEVO.Common.Util.ConvertGuidToInt(app.RefID))
-                    Case AppointmentType.MeetingByRegister
+                    Case AppointmentType.EfrsbWorkerMeeting
                         prop.EventKind = "СР"
                         prop.EventSource = EfrsbSource
                         FillMeetingProperties(prop, OBVEVO.Common.Util.ConvertGuidToInt(app.RefID))
-                    Case AppointmentType.MeetingByProcedure
+                    Case AppointmentType.EfrsbParticipantsBuildingMeeting
                         prop.EventKind = "СД"
                         prop.EventSource = EfrsbSource
                         FillMeetingProperties(prop, OBVEVO.Common.Util.ConvertGuidToInt(app.RefID))
@@ -681,15 +681,15 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
             Dim debtName As String = BO.DeptorBO.GetShortDebtorName(debtor)
 
             Select Case type
-                Case AppointmentType.TradeByAuear
+                Case AppointmentType.EfrsbTrade
                     Return $"Торги: {debtName}"
-                Case AppointmentType.MeetingByOil
+                Case AppointmentType.EfrsbCreditorMeeting
                     Return $"СК: {debtName}"
-                Case AppointmentType.MeetingByCreditor
+                Case AppointmentType.EfrsbCommitteeMeeting
                     Return $"КК: {debtName}"
-                Case AppointmentType.MeetingByRegister
+                Case AppointmentType.EfrsbWorkerMeeting
                     Return $"СР: {debtName}"
-                Case AppointmentType.MeetingByProcedure
+                Case AppointmentType.EfrsbParticipantsBuildingMeeting
                     Return $"СД: {debtName}"
             End Select
             Return String.Empty

@@ -3,7 +3,7 @@ Imports OBVEVO.Domain.Efrsb
 Namespace BO
 
     ''' <summary>The EFRSB messages loaded for the debtors (ElrolorMessages).</summary>
-    Public NotInheritable Class ElrolorMessagesBO
+    Partial Public NotInheritable Class ElrolorMessagesBO
 
         Private Sub New()
         End Sub
