@@ -170,12 +170,12 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
         ''' </summary>
         Private Function BuildSummary(ByVal app As Appointment, ByVal debtor As DeptorDS.DeptorRow, ByVal prop As GoogleExtendedProperties) As String
             Dim shortText As String = If(app.ShortDescription, String.Empty)
-            Dim names As New List(Of String)()
+            ' Without a debtor, or with an empty name, nothing is added (an empty name is in every text).
             If debtor IsNot Nothing Then
-                names.Add(BO.DeptorBO.GetShortDebtorName(debtor))
-                If Not debtor.IsnameNull() Then names.Add(debtor.name)
+                Dim debtorName As String = If(debtor.IsnameNull(), String.Empty, debtor.name)
+                Dim shortName As String = If(BO.DeptorBO.GetShortDebtorName(debtor), String.Empty)
+                If Not shortText.Contains(shortName) AndAlso Not shortText.Contains(debtorName) Then FillProcedureName(app, prop)
             End If
-            If Not names.Any(Function(n) Not String.IsNullOrEmpty(n) AndAlso shortText.Contains(n)) Then FillProcedureName(app, prop)
 
             If String.IsNullOrEmpty(prop.ProcedureName) Then Return shortText
             Return String.Format("{0} ({1})", shortText, prop.ProcedureName)
