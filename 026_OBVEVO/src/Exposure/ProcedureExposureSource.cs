@@ -2,6 +2,7 @@ namespace Exposure
 {
     using gartaro.datamart;
     using static gartaro.datamart.Client;
+    using Exception = System.Exception;
     using Newtonsoft.Json;
     using OBVEVO.Data;
     using OBVEVO.Data.BO;

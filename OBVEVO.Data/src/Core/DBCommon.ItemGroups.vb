@@ -77,6 +77,32 @@ Partial Module DBCommon
         mcPretensions = 30
         <CodeAndDescription("mcTransactionsCourt", "Сделки, оспариваемые в суде"), EnumGuid("{00000020-0000-0000-0000-000000000000}")>
         mcTransactionsCourt = 31
+        ''' <summary>
+        ''' The citizen's receivables (the personal group 0000001C) and the groups the data-mart exposure
+        ''' sorts the estate by (026 ProcedureExposureSource); no system row stands for the latter in the schema.
+        ''' </summary>
+        <CodeAndDescription("Receivables", "Дебиторская задолженность"), EnumGuid("{0000001C-0000-0000-0000-000000000000}")>
+        Receivables = 32
+        <CodeAndDescription("ConditionallyEstate", "Недвижимое имущество (условно-ликвидное)"), EnumGuid("{00000021-0000-0000-0000-000000000000}")>
+        ConditionallyEstate = 33
+        <CodeAndDescription("SubconditionallyEstate", "Недвижимое имущество (подгруппа условно-ликвидного)"), EnumGuid("{00000022-0000-0000-0000-000000000000}")>
+        SubconditionallyEstate = 34
+        <CodeAndDescription("IlliquidEstate", "Недвижимое имущество (неликвидное)"), EnumGuid("{00000023-0000-0000-0000-000000000000}")>
+        IlliquidEstate = 35
+        <CodeAndDescription("SubIlliquidEstate", "Недвижимое имущество (подгруппа неликвидного)"), EnumGuid("{00000024-0000-0000-0000-000000000000}")>
+        SubIlliquidEstate = 36
+        <CodeAndDescription("Illiquid", "Неликвидные"), EnumGuid("{00000025-0000-0000-0000-000000000000}")>
+        Illiquid = 37
+        <CodeAndDescription("ConditionallyLiquid", "Условно-ликвидные"), EnumGuid("{00000026-0000-0000-0000-000000000000}")>
+        ConditionallyLiquid = 38
+        <CodeAndDescription("ApprovedExpenses", "Утвержденные расходы"), EnumGuid("{00000027-0000-0000-0000-000000000000}")>
+        ApprovedExpenses = 39
+        <CodeAndDescription("ConditionalReceivables", "Условная дебиторская задолженность"), EnumGuid("{00000028-0000-0000-0000-000000000000}")>
+        ConditionalReceivables = 40
+        <CodeAndDescription("AdditionalDocumentation", "Дополнительная документация"), EnumGuid("{00000029-0000-0000-0000-000000000000}")>
+        AdditionalDocumentation = 41
+        <CodeAndDescription("AdditionalMaterials", "Дополнительные материалы"), EnumGuid("{0000002A-0000-0000-0000-000000000000}")>
+        AdditionalMaterials = 42
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
