@@ -134,7 +134,7 @@ namespace GARTARO.NameDeclension.Core
         /// <param name="text">Текст</param>
         /// <param name="p">Новый падеж</param>
         /// <returns>Склонённый текст</returns>
-        public static string GetTextToPadezh(string text, Padezh p)
+        public static string GetTextToPadezh(this string text, Padezh p)
         {
             // Null and empty input is returned unchanged. Any text whose analysis gives an empty
             // nominative is also returned as given, whatever case was asked for.

@@ -595,6 +595,11 @@ namespace Interop.Datamart
         ManagerAppRMRSOpened,
         // packet requests: the recipients' names filled from the lookup, the debtor's children chosen
         dmsNameOfPacketRequestReceiversIsFilledInLookup,
-        dmFamilyOfDebtorHaveChildList
+        dmFamilyOfDebtorHaveChildList,
+        // the citizen's bankruptcy petition (081): imported into the program, saved to and loaded from a file, printed
+        SB_ExportToAMA,
+        SB_ExportToFile,
+        SB_ImportFromFile,
+        SB_PrintPetition
     }
 }

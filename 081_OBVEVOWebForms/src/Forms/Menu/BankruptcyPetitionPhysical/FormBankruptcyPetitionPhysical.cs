@@ -159,11 +159,11 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 // already finished or failed. After the dialog closes, a state still Running means
                 // the run ended early, either because the INN did not match (no target and no
                 // exception) or because of an error.
-                if (mgr.ProcArgs.State == State.Idle)
+                if (mgr.ProcArgs.State == State.StartProcess)
                 {
                     dlg.ShowDialog();
                     dlg.Dispose();
-                    if (mgr.ProcArgs.State == State.Running)
+                    if (mgr.ProcArgs.State == State.ErrorProcess)
                     {
                         // A null target with no exception means the petition's INN differs from
                         // the current debtor's INN, and nothing is imported.
@@ -178,7 +178,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                             return;
                         }
                     }
-                    else if (mgr.ProcArgs.State == State.Canceled)
+                    else if (mgr.ProcArgs.State == State.CancelProcess)
                         return;
                 }
                 // Failure and empty-data checks also run when the dialog was skipped, so an import
@@ -309,7 +309,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
         {
             var printPetition = new PrintPetition(_printMethod, _openDocMethod);
             printPetition.Print(content);
-            if (printPetition.ProcArgs.State == State.Idle)
+            if (printPetition.ProcArgs.State == State.StartProcess)
             {
                 var dlg = new FormProgress("Печать заявления о банкротстве", printPetition);
                 dlg.ShowDialog();
@@ -413,7 +413,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             if (_openDocMethod != null)
                 _openDocMethod(fileName);
             ProcArgs.Position = 19;
-            ProcArgs.State = State.Completed;
+            ProcArgs.State = State.EndProcess;
         }
     }
 }

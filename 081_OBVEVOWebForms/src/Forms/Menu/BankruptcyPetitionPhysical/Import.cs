@@ -1,3 +1,5 @@
+using GARTARO.NameDeclension.Core;
+using Declension = OBVEVO.Domain.Declension;
 using log4net;
 using Newtonsoft.Json;
 using OBVEVO.Common;
@@ -86,7 +88,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 }
                 if (TargetManProc == null)
                 {
-                    ProcArgs.State = State.Error;
+                    ProcArgs.State = State.ErrorProcess;
                     return;
                 }
                 ProcArgs.Position = 4;  
@@ -193,13 +195,13 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                     IsNoDataToImport = noDataToImport;
                     ProcArgs.Position = 20;
                 }
-                ProcArgs.State = State.Normal;
+                ProcArgs.State = State.EndProcess;
             }
             catch (Exception ex)
             {
                 // Any exception is kept for the caller in ImportException. The worker thread is
                 // then aborted, so nothing after this point runs.
-                ProcArgs.State = State.Error;
+                ProcArgs.State = State.ErrorProcess;
                 _importException = ex;
                 CurrentThread.Abort();
             }
@@ -553,7 +555,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             IList<CreditorRegistryDS> notСollateralizedDS,
             IList<CreditorRegistryDS> penaltiesDS,
             ContactDS contactDS,
-            ref long claimNo,
+            ref int claimNo,
             ref long creditorNo,
             StringBuilder log,
             int number)
@@ -645,7 +647,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             IList<CreditorRegistryDS> notСollateralizedDS,
             IList<CreditorRegistryDS> penaltiesDS,
             ContactDS contactDS,
-            ref long claimNo,
+            ref int claimNo,
             ref long creditorNo,
             StringBuilder log,
             int number)
@@ -808,7 +810,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             var itemData = new DebtorsDebtItem
             {
                 GroupId = targeItemGroup,
-                AccountsReceivableStatus = AccountsReceivableStatuses.Действительная
+                AccountsReceivableStatus = AccountsReceivableStatuses.NotPayed
             };
             if (contact != null && !string.IsNullOrEmpty(contact.name)) itemData.Name = contact.name;
             if (contact != null && !string.IsNullOrEmpty(contact.inn)) itemData.INN = contact.inn;
@@ -877,7 +879,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             var itemData = new DebtorsDebtItem
             {
                 GroupId = targeItemGroup,
-                AccountsReceivableStatus = AccountsReceivableStatuses.Действительная
+                AccountsReceivableStatus = AccountsReceivableStatuses.NotPayed
             };
             if (contact != null && !string.IsNullOrEmpty(contact.name)) itemData.Name = contact.name;
             itemData.Price = balance.ToString();
@@ -1537,10 +1539,10 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 }
                 // Declined forms are used in the display name only; the raw codes are kept in the
                 // JSON.
-                string capital = string.IsNullOrEmpty(shares.capital) ? string.Empty : shares.capital.GetTextToPadezh(Declension.Padezh.В);
+                string capital = string.IsNullOrEmpty(shares.capital) ? string.Empty : shares.capital.GetTextToPadezh(Declension.Padezh.Accusative);
                 // form_incorporation must be an integer index from 0 to 7 into forms. A missing or
                 // out-of-range value throws, and the whole import fails.
-                string formIncorporation = forms[int.Parse(shares.form_incorporation)].GetTextToPadezh(Declension.Padezh.Р);
+                string formIncorporation = forms[int.Parse(shares.form_incorporation)].GetTextToPadezh(Declension.Padezh.Genitive);
                 targetItem.name = string.Format("Доля в {0} {1} {2} ({3})", capital, formIncorporation, shares.name, shares.address.text);
                 targetItem.manproc_id = TargetManProc.manproc_id;
                 var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Shares);
@@ -1552,7 +1554,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 var comment = "Импортированные данные: {0} {1} {2} {3} {4} {5} {6} {7}";
                 targetItem.comment += string.Format(
                     comment,
-                    shares.capital_sum != string.Empty ? shares.capital.GetTextToPadezh(Declension.Padezh.Р) + " - " + shares.capital_sum : string.Empty,
+                    shares.capital_sum != string.Empty ? shares.capital.GetTextToPadezh(Declension.Padezh.Genitive) + " - " + shares.capital_sum : string.Empty,
                     shares.proportion_portion != string.Empty ? ", доля участия - " + shares.proportion_portion : string.Empty,
                     shares.proportion_nominal != string.Empty ? ", номинальная стоимость - " + shares.proportion_nominal : string.Empty,
                     shares.proportion_stock != string.Empty ? ", количество акций - " + shares.proportion_stock : string.Empty,
@@ -1644,7 +1646,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                     // the name.
                     var error = otherSecurities.person_released_security == string.Empty;
                     targetItem.name = otherSecurities.name + " " +
-                        otherSecurities.person_released_security.GetTextToPadezh(Declension.Padezh.Р);
+                        otherSecurities.person_released_security.GetTextToPadezh(Declension.Padezh.Genitive);
                     targetItem.manproc_id = TargetManProc.manproc_id;
                     var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities);
                     targetItem.group_id = groupId;
@@ -1914,7 +1916,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             }
             else
             {
-                itemData.StorageType = ValueableStorageType.Bank;
+                itemData.StorageType = ValueableStorageType.BankDepositBox;
                 if (!string.IsNullOrEmpty(cash.location_credit_institution))
                 {
                     itemData.StorageCreditInstitution = cash.location_credit_institution;
