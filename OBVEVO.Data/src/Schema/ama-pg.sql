@@ -1871,3 +1871,13 @@ CREATE TABLE FilterStorage (
     user_id uuid PRIMARY KEY,
     filters bytea
 );
+
+
+-- 026
+-- An estate item's category and stage of bidding are numbers (GARTARO.Domain BiddingItemCategories,
+-- BiddingItemStages) and to whom the data mart shows it are flags, as the exposure
+-- (ProcedureExposureSource), the item form and the data-mart sender read them.
+ALTER TABLE ItemList ALTER COLUMN category_id TYPE integer USING NULL,
+    ALTER COLUMN bidding_stage_id TYPE integer USING NULL,
+    ALTER COLUMN recepient_all TYPE boolean USING recepient_all::boolean,
+    ALTER COLUMN recepient_pro TYPE boolean USING recepient_pro::boolean;

@@ -703,8 +703,8 @@ Partial Public Class ItemListDS
                     ByVal at_dm_for_bidding As Boolean,  _
                     ByVal author As System.Guid,  _
                     ByVal bank As System.Guid,  _
-                    ByVal bidding_stage_id As System.Guid,  _
-                    ByVal category_id As System.Guid,  _
+                    ByVal bidding_stage_id As Integer,  _
+                    ByVal category_id As Integer,  _
                     ByVal claim_id As System.Guid,  _
                     ByVal comment As String,  _
                     ByVal data_state_id As System.Guid,  _
@@ -738,8 +738,8 @@ Partial Public Class ItemListDS
                     ByVal price_sold As Double,  _
                     ByVal quantity As Double,  _
                     ByVal reason_for_exclusion As String,  _
-                    ByVal recepient_all As String,  _
-                    ByVal recepient_pro As String,  _
+                    ByVal recepient_all As Boolean,  _
+                    ByVal recepient_pro As Boolean,  _
                     ByVal recepient_pro_json As String,  _
                     ByVal region_code As String,  _
                     ByVal registry_id As System.Guid,  _
@@ -856,9 +856,9 @@ Partial Public Class ItemListDS
             Me.Columns.Add(Me.columnauthor)
             Me.columnbank = New System.Data.DataColumn("bank", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnbank)
-            Me.columnbidding_stage_id = New System.Data.DataColumn("bidding_stage_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.columnbidding_stage_id = New System.Data.DataColumn("bidding_stage_id", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnbidding_stage_id)
-            Me.columncategory_id = New System.Data.DataColumn("category_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.columncategory_id = New System.Data.DataColumn("category_id", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columncategory_id)
             Me.columnclaim_id = New System.Data.DataColumn("claim_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnclaim_id)
@@ -926,9 +926,9 @@ Partial Public Class ItemListDS
             Me.Columns.Add(Me.columnquantity)
             Me.columnreason_for_exclusion = New System.Data.DataColumn("reason_for_exclusion", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnreason_for_exclusion)
-            Me.columnrecepient_all = New System.Data.DataColumn("recepient_all", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnrecepient_all = New System.Data.DataColumn("recepient_all", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepient_all)
-            Me.columnrecepient_pro = New System.Data.DataColumn("recepient_pro", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnrecepient_pro = New System.Data.DataColumn("recepient_pro", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepient_pro)
             Me.columnrecepient_pro_json = New System.Data.DataColumn("recepient_pro_json", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnrecepient_pro_json)
@@ -1156,10 +1156,10 @@ Partial Public Class ItemListDS
             End Set
         End Property
         
-        Public Property bidding_stage_id() As System.Guid
+        Public Property bidding_stage_id() As Integer
             Get
                 Try 
-                    Return CType(Me(Me.tableItemList.bidding_stage_idColumn),System.Guid)
+                    Return CType(Me(Me.tableItemList.bidding_stage_idColumn),Integer)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1169,10 +1169,10 @@ Partial Public Class ItemListDS
             End Set
         End Property
         
-        Public Property category_id() As System.Guid
+        Public Property category_id() As Integer
             Get
                 Try 
-                    Return CType(Me(Me.tableItemList.category_idColumn),System.Guid)
+                    Return CType(Me(Me.tableItemList.category_idColumn),Integer)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1611,10 +1611,10 @@ Partial Public Class ItemListDS
             End Set
         End Property
         
-        Public Property recepient_all() As String
+        Public Property recepient_all() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableItemList.recepient_allColumn),String)
+                    Return CType(Me(Me.tableItemList.recepient_allColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -1624,10 +1624,10 @@ Partial Public Class ItemListDS
             End Set
         End Property
         
-        Public Property recepient_pro() As String
+        Public Property recepient_pro() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableItemList.recepient_proColumn),String)
+                    Return CType(Me(Me.tableItemList.recepient_proColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
