@@ -35,6 +35,8 @@ Namespace BO
             row.item_sold = False
             row.is_personal = False
             row.has_pinned_file = False
+            ' The petition import appends to a new item's comment.
+            row.comment = String.Empty
             Return row
         End Function
 
