@@ -250,7 +250,7 @@ Public Class FormImportProcedure
         If Common.Common.g_IsProPlus Then
             Dim manager As Data.ManagerDS.ManagerRow = CType(row, Data.ManagerDS.ManagerRow)
 
-            linkChooseManager.txtText.Text = GARTARO.Common.StringUtils.FullName(manager.firstname, manager.middlename, manager.lastname)
+            linkChooseManager.txtText.Text = Common.StringUtils.FullName(manager.firstname, manager.middlename, manager.lastname)
             linkChooseManager.txtText.BackColor = Color.White
             btnNext.Enabled = True
             _managerID = manager.manager_id
@@ -403,13 +403,13 @@ Public Class FormImportProcedure
 
         ' Either outcome turns Cancel into Close, which FormClosing reads to skip cancelling.
         Select Case e.State
-            Case Sys.State.Failed
+            Case Sys.State.ErrorProcess
                 ProgressBar.Value = ProgressBar.Maximum
                 lblInfo.Text = "Импорт завершился с ошибкой"
                 btnCancel.Enabled = True
                 btnCancel.Text = "Закрыть"
                 btnNext.Enabled = False
-            Case Sys.State.Succeeded
+            Case Sys.State.EndProcess
                 ProgressBar.Value = ProgressBar.Maximum
                 lblInfo.Text = "Импорт успешно завершен"
                 btnCancel.Text = "Закрыть"

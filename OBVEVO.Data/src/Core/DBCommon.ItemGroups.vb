@@ -78,31 +78,51 @@ Partial Module DBCommon
         <CodeAndDescription("mcTransactionsCourt", "Сделки, оспариваемые в суде"), EnumGuid("{00000020-0000-0000-0000-000000000000}")>
         mcTransactionsCourt = 31
         ''' <summary>
+        ''' The groups the estate texts of the reports (100 KMObjectsText) pick their wording by; no
+        ''' system row stands for them in the schema. 32 is skipped: its id is mcTransactionsCourt's.
+        ''' </summary>
+        Pledge = 33
+        TransportRetraining = 34
+        OfficeEquipmentRetraining = 35
+        TechEquipmentRetraining = 36
+        Livestock = 37
+        Vehicles = 38
+        Stocks = 39
+        StocksOther = 40
+        RealEstateIncome = 41
+        RealEstateWealth = 42
+        RealEstatePledge = 43
+        TechEquipment = 44
+        Standing = 45
+        OfficeEquipment = 46
+        Transport_retraining = 47
+        BankDepositeAccounts = 48
+        ''' <summary>
         ''' The citizen's receivables (the personal group 0000001C) and the groups the data-mart exposure
         ''' sorts the estate by (026 ProcedureExposureSource); no system row stands for the latter in the schema.
         ''' </summary>
         <CodeAndDescription("Receivables", "Дебиторская задолженность"), EnumGuid("{0000001C-0000-0000-0000-000000000000}")>
-        Receivables = 32
-        <CodeAndDescription("ConditionallyEstate", "Недвижимое имущество (условно-ликвидное)"), EnumGuid("{00000021-0000-0000-0000-000000000000}")>
-        ConditionallyEstate = 33
-        <CodeAndDescription("SubconditionallyEstate", "Недвижимое имущество (подгруппа условно-ликвидного)"), EnumGuid("{00000022-0000-0000-0000-000000000000}")>
-        SubconditionallyEstate = 34
-        <CodeAndDescription("IlliquidEstate", "Недвижимое имущество (неликвидное)"), EnumGuid("{00000023-0000-0000-0000-000000000000}")>
-        IlliquidEstate = 35
-        <CodeAndDescription("SubIlliquidEstate", "Недвижимое имущество (подгруппа неликвидного)"), EnumGuid("{00000024-0000-0000-0000-000000000000}")>
-        SubIlliquidEstate = 36
-        <CodeAndDescription("Illiquid", "Неликвидные"), EnumGuid("{00000025-0000-0000-0000-000000000000}")>
-        Illiquid = 37
-        <CodeAndDescription("ConditionallyLiquid", "Условно-ликвидные"), EnumGuid("{00000026-0000-0000-0000-000000000000}")>
-        ConditionallyLiquid = 38
-        <CodeAndDescription("ApprovedExpenses", "Утвержденные расходы"), EnumGuid("{00000027-0000-0000-0000-000000000000}")>
-        ApprovedExpenses = 39
-        <CodeAndDescription("ConditionalReceivables", "Условная дебиторская задолженность"), EnumGuid("{00000028-0000-0000-0000-000000000000}")>
-        ConditionalReceivables = 40
-        <CodeAndDescription("AdditionalDocumentation", "Дополнительная документация"), EnumGuid("{00000029-0000-0000-0000-000000000000}")>
-        AdditionalDocumentation = 41
-        <CodeAndDescription("AdditionalMaterials", "Дополнительные материалы"), EnumGuid("{0000002A-0000-0000-0000-000000000000}")>
-        AdditionalMaterials = 42
+        Receivables = 49
+        <CodeAndDescription("ConditionallyEstate", "Недвижимое имущество (условно-ликвидное)")>
+        ConditionallyEstate = 50
+        <CodeAndDescription("SubconditionallyEstate", "Недвижимое имущество (подгруппа условно-ликвидного)")>
+        SubconditionallyEstate = 51
+        <CodeAndDescription("IlliquidEstate", "Недвижимое имущество (неликвидное)")>
+        IlliquidEstate = 52
+        <CodeAndDescription("SubIlliquidEstate", "Недвижимое имущество (подгруппа неликвидного)")>
+        SubIlliquidEstate = 53
+        <CodeAndDescription("Illiquid", "Неликвидные")>
+        Illiquid = 54
+        <CodeAndDescription("ConditionallyLiquid", "Условно-ликвидные")>
+        ConditionallyLiquid = 55
+        <CodeAndDescription("ApprovedExpenses", "Утвержденные расходы")>
+        ApprovedExpenses = 56
+        <CodeAndDescription("ConditionalReceivables", "Условная дебиторская задолженность")>
+        ConditionalReceivables = 57
+        <CodeAndDescription("AdditionalDocumentation", "Дополнительная документация")>
+        AdditionalDocumentation = 58
+        <CodeAndDescription("AdditionalMaterials", "Дополнительные материалы")>
+        AdditionalMaterials = 59
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>

@@ -596,6 +596,15 @@ namespace Interop.Datamart
         // packet requests: the recipients' names filled from the lookup, the debtor's children chosen
         dmsNameOfPacketRequestReceiversIsFilledInLookup,
         dmFamilyOfDebtorHaveChildList,
+        // 032 GARTARO.Data.CS: the sections its forms and controllers send
+        ApiCheckDataRPCapture,
+        InfoAboutFADebtorPhysical_BKOrIP,
+        InfoAboutFADebtorPhysical_RIOrUD,
+        OnAcceptAPIDataRP,
+        OnAcceptSettingsDataRP,
+        SaveReportSettingManagerPatt,
+        SectionOwnerPageMp,
+        Предложение_ВУ,
         // the citizen's bankruptcy petition (081): imported into the program, saved to and loaded from a file, printed
         SB_ExportToAMA,
         SB_ExportToFile,
