@@ -141,7 +141,7 @@ namespace OBVEVO.CaseBook.CourtMessages
                     appointment.Description = AppointmentBO.DescriptionHelper.GetDefaultDescription(appointment, deptorRow);
                     appointment.AssigneeId = user.Id;
                     appointment.AuthorID = user.Id;
-                    appointment.TaskStatus = (int)TaskStatusEnum.New;
+                    appointment.TaskStatus = (int)AppointmentTaskStatusEnum.Open;
                     appointment.Histories = TaskHistoryHelper.CreateHistoryItem(user);
                     GetAddressSetter(appointment, am.CourtName, addressDict);
                     

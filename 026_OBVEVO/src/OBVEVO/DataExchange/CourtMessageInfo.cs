@@ -12,6 +12,7 @@ namespace OBVEVO.DataExchange
     public class CourtMessageInfo
     {
         public DateTime Date { get; set; }
+        public Guid CaseBookId { get; set; }
         public string RoomNumber { get; set; }
         public string CourtName { get; set; }
         public string FileName { get; set; }

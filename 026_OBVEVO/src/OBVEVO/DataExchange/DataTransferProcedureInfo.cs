@@ -121,5 +121,10 @@ namespace OBVEVO.DataExchange
             get { return sendKmForBidding; }
             set { sendKmForBidding = value; }
         }
+
+        /// <summary>
+        /// The case card of the procedure in the case book (its documents' links name it).
+        /// </summary>
+        public System.Guid CaseBookProcedureId { get; set; }
     }
 }

@@ -95,6 +95,10 @@ namespace GARTARO.Domain
         /// </summary>
         AssemblyReg =18,
         /// <summary>
+        /// Судебное заседание из картотеки дел
+        /// </summary>
+        CalendarHearing = 19,
+        /// <summary>
         /// Необходимо выполнить резервное копирование базы данных
         /// </summary>
         DatabaseBackupRemind = 21,
