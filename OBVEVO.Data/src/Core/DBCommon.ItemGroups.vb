@@ -121,6 +121,32 @@ Partial Module DBCommon
         OfficeEquipment = 54
         Transport_retraining = 55
         BankDepositeAccounts = 56
+        ''' <summary>
+        ''' The citizen's receivables (the personal group 0000001C) and the groups the data-mart exposure
+        ''' sorts the estate by (026 ProcedureExposureSource); no system row stands for the latter in the schema.
+        ''' </summary>
+        <CodeAndDescription("Receivables", "Дебиторская задолженность"), EnumGuid("{0000001C-0000-0000-0000-000000000000}")>
+        Receivables = 57
+        <CodeAndDescription("ConditionallyEstate", "Недвижимое имущество (условно-ликвидное)")>
+        ConditionallyEstate = 58
+        <CodeAndDescription("SubconditionallyEstate", "Недвижимое имущество (подгруппа условно-ликвидного)")>
+        SubconditionallyEstate = 59
+        <CodeAndDescription("IlliquidEstate", "Недвижимое имущество (неликвидное)")>
+        IlliquidEstate = 60
+        <CodeAndDescription("SubIlliquidEstate", "Недвижимое имущество (подгруппа неликвидного)")>
+        SubIlliquidEstate = 61
+        <CodeAndDescription("Illiquid", "Неликвидные")>
+        Illiquid = 62
+        <CodeAndDescription("ConditionallyLiquid", "Условно-ликвидные")>
+        ConditionallyLiquid = 63
+        <CodeAndDescription("ApprovedExpenses", "Утвержденные расходы")>
+        ApprovedExpenses = 64
+        <CodeAndDescription("ConditionalReceivables", "Условная дебиторская задолженность")>
+        ConditionalReceivables = 65
+        <CodeAndDescription("AdditionalDocumentation", "Дополнительная документация")>
+        AdditionalDocumentation = 66
+        <CodeAndDescription("AdditionalMaterials", "Дополнительные материалы")>
+        AdditionalMaterials = 67
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>

@@ -1883,3 +1883,13 @@ ALTER TABLE CreditorClaim ADD COLUMN IF NOT EXISTS has_update boolean;
 ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS to_calculation boolean;
 ALTER TABLE CreditorClaim ALTER COLUMN claim_guid TYPE uuid USING claim_guid::uuid;
 ALTER TABLE CreditorClaim ALTER COLUMN votcommon_guid TYPE uuid USING votcommon_guid::uuid;
+
+
+-- 026
+-- An estate item's category and stage of bidding are numbers (GARTARO.Domain BiddingItemCategories,
+-- BiddingItemStages) and to whom the data mart shows it are flags, as the exposure
+-- (ProcedureExposureSource), the item form and the data-mart sender read them.
+ALTER TABLE ItemList ALTER COLUMN category_id TYPE integer USING NULL,
+    ALTER COLUMN bidding_stage_id TYPE integer USING NULL,
+    ALTER COLUMN recepient_all TYPE boolean USING recepient_all::boolean,
+    ALTER COLUMN recepient_pro TYPE boolean USING recepient_pro::boolean;

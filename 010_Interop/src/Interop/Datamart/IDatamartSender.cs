@@ -604,6 +604,11 @@ namespace Interop.Datamart
         OnAcceptSettingsDataRP,
         SaveReportSettingManagerPatt,
         SectionOwnerPageMp,
-        Предложение_ВУ
+        Предложение_ВУ,
+        // the citizen's bankruptcy petition (081): imported into the program, saved to and loaded from a file, printed
+        SB_ExportToAMA,
+        SB_ExportToFile,
+        SB_ImportFromFile,
+        SB_PrintPetition
     }
 }
