@@ -18,7 +18,6 @@ namespace Complaints
 
     using OBVEVO.Data.CS;
 
-    using OBVEVO.Domain.Debtor.Main;
 
     using OBVEVO.Domain.Procedures;
 
@@ -57,8 +56,8 @@ namespace Complaints
             // Amounts start in thousands (divisor 1000, three decimals) and switch to rubles
             // (divisor 1, two decimals) when the unit setting for this debtor kind is off. For
             // example, 12345.67 prints as "12.346" in thousands and "12345.67" in rubles.
-            if ((!DBCommon.ProcedureForPhysical(procedureId) && !(Settings.Instance.AIsUnitThousand)) ||
-                (DBCommon.ProcedureForPhysical(procedureId) && !(Settings.Instance.AIsUnitThousandPhysical)))
+            if ((!DBCommon.ProcedureForPhysical(procedureId) && !(OBVEVO.Common.Settings.Instance.AIsUnitThousand)) ||
+                (DBCommon.ProcedureForPhysical(procedureId) && !(OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical)))
             {
                 divisor = 1; amountFormat = "{0:0.00}";
             }
@@ -76,7 +75,7 @@ namespace Complaints
             List<Расход> expenses = new List<Расход>();
             // In grouped mode one line is produced per category, with no protocol date or number.
             // Otherwise one line is produced per transaction, numbered in date order.
-            if (Settings.Instance.AGroupAccountCategory)
+            if (OBVEVO.Common.Settings.Instance.AGroupAccountCategory)
                 {
                     Hashtable categorySums = new Hashtable();
                     Dictionary<string, string> categoryPurposes = new Dictionary<string, string>();
@@ -241,7 +240,7 @@ namespace Complaints
             DateTime endDate = !periodEnd.HasValue ? System.DateTime.Now : periodEnd.Value;
             decimal total = 0;
             List<Расход> expenses = new List<Расход>();
-            if (Settings.Instance.AGroupAccountCategory)
+            if (OBVEVO.Common.Settings.Instance.AGroupAccountCategory)
             {
                 Hashtable categorySums = new Hashtable();
                 Dictionary<string, string> categoryPurposes = new Dictionary<string, string>();

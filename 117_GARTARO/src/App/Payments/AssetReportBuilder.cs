@@ -61,12 +61,12 @@ namespace App.Payments
                             Включается = new СтоимостьОбъекта()
                             {
                                 Балансовая_стоимость = i.ItogBalancedInc,
-                                Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceInc : i.ItogEstimatedInc
+                                Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceInc : i.ItogEstimatedInc
                             },
                             Исключается = new СтоимостьОбъекта()
                             {
                                 Балансовая_стоимость = i.ItogBalancedExc,
-                                Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceExc : i.ItogEstimatedExc
+                                Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceExc : i.ItogEstimatedExc
                             }
                         },
                         Категории_объектов = i.SubGroup.Select(ii => new Категория_объектов_КМ()
@@ -77,12 +77,12 @@ namespace App.Payments
                                 Включается = new СтоимостьОбъекта()
                                 {
                                     Балансовая_стоимость = ii.ItogBalancedInc,
-                                    Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceInc : ii.ItogEstimatedInc
+                                    Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceInc : ii.ItogEstimatedInc
                                 },
                                 Исключается = new СтоимостьОбъекта()
                                 {
                                     Балансовая_стоимость = ii.ItogBalancedExc,
-                                    Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceExc : ii.ItogEstimatedExc
+                                    Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceExc : ii.ItogEstimatedExc
                                 }
                             },
                             Подкатегории_объектов_КМ = ii.SubGroup.Select(iii => new Подкатегория_объектов_КМ()
@@ -93,12 +93,12 @@ namespace App.Payments
                                     Включается = new СтоимостьОбъекта()
                                     {
                                         Балансовая_стоимость = iii.ItogBalancedInc,
-                                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceInc : iii.ItogEstimatedInc
+                                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceInc : iii.ItogEstimatedInc
                                     },
                                     Исключается = new СтоимостьОбъекта()
                                     {
                                         Балансовая_стоимость = iii.ItogBalancedExc,
-                                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceExc : iii.ItogEstimatedExc
+                                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceExc : iii.ItogEstimatedExc
                                     }
                                 }
                             }).ToList()
@@ -109,12 +109,12 @@ namespace App.Payments
                         Включается = new СтоимостьОбъекта()
                         {
                             Балансовая_стоимость = ExtrafloatingAssets.ItogBalancedInc,
-                            Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ExtrafloatingAssets.ItogoMarketPlaceInc : ExtrafloatingAssets.ItogEstimatedInc
+                            Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ExtrafloatingAssets.ItogoMarketPlaceInc : ExtrafloatingAssets.ItogEstimatedInc
                         },
                         Исключается = new СтоимостьОбъекта()
                         {
                             Балансовая_стоимость = ExtrafloatingAssets.ItogBalancedExc,
-                            Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ExtrafloatingAssets.ItogoMarketPlaceExc : ExtrafloatingAssets.ItogEstimatedExc
+                            Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ExtrafloatingAssets.ItogoMarketPlaceExc : ExtrafloatingAssets.ItogEstimatedExc
                         }
                     }
                 },
@@ -129,12 +129,12 @@ namespace App.Payments
                             Включается = new СтоимостьОбъекта()
                             {
                                 Балансовая_стоимость = i.ItogBalancedInc,
-                                Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceInc : i.ItogEstimatedInc
+                                Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceInc : i.ItogEstimatedInc
                             },
                             Исключается = new СтоимостьОбъекта()
                             {
                                 Балансовая_стоимость = i.ItogBalancedExc,
-                                Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceExc : i.ItogEstimatedExc
+                                Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceExc : i.ItogEstimatedExc
                             }
                         },
                         Категории_объектов = i.SubGroup.Select(ii => new Категория_объектов_КМ()
@@ -145,12 +145,12 @@ namespace App.Payments
                                 Включается = new СтоимостьОбъекта()
                                 {
                                     Балансовая_стоимость = ii.ItogBalancedInc,
-                                    Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceInc : ii.ItogEstimatedInc
+                                    Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceInc : ii.ItogEstimatedInc
                                 },
                                 Исключается = new СтоимостьОбъекта()
                                 {
                                     Балансовая_стоимость = ii.ItogBalancedExc,
-                                    Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceExc : ii.ItogEstimatedExc
+                                    Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceExc : ii.ItogEstimatedExc
                                 }
                             },
                             Подкатегории_объектов_КМ = ii.SubGroup.Select(iii => new Подкатегория_объектов_КМ()
@@ -161,12 +161,12 @@ namespace App.Payments
                                     Включается = new СтоимостьОбъекта()
                                     {
                                         Балансовая_стоимость = iii.ItogBalancedInc,
-                                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceInc : iii.ItogEstimatedInc
+                                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceInc : iii.ItogEstimatedInc
                                     },
                                     Исключается = new СтоимостьОбъекта()
                                     {
                                         Балансовая_стоимость = iii.ItogBalancedExc,
-                                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceExc : iii.ItogEstimatedExc
+                                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceExc : iii.ItogEstimatedExc
                                     }
                                 }
                             }).ToList()
@@ -177,12 +177,12 @@ namespace App.Payments
                         Включается = new СтоимостьОбъекта()
                         {
                             Балансовая_стоимость = FloatingAssets.ItogBalancedInc,
-                            Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? FloatingAssets.ItogoMarketPlaceInc : FloatingAssets.ItogEstimatedInc
+                            Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? FloatingAssets.ItogoMarketPlaceInc : FloatingAssets.ItogEstimatedInc
                         },
                         Исключается = new СтоимостьОбъекта()
                         {
                             Балансовая_стоимость = FloatingAssets.ItogBalancedExc,
-                            Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? FloatingAssets.ItogoMarketPlaceExc : FloatingAssets.ItogEstimatedExc
+                            Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? FloatingAssets.ItogoMarketPlaceExc : FloatingAssets.ItogEstimatedExc
                         }
                     }
                 },
@@ -191,12 +191,12 @@ namespace App.Payments
                     Включается = new СтоимостьОбъекта()
                     {
                         Балансовая_стоимость = AllItems.ItogBalancedInc,
-                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? AllItems.ItogoMarketPlaceInc : AllItems.ItogEstimatedInc
+                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? AllItems.ItogoMarketPlaceInc : AllItems.ItogEstimatedInc
                     },
                     Исключается = new СтоимостьОбъекта()
                     {
                         Балансовая_стоимость = AllItems.ItogBalancedExc,
-                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? AllItems.ItogoMarketPlaceExc : AllItems.ItogEstimatedExc
+                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? AllItems.ItogoMarketPlaceExc : AllItems.ItogEstimatedExc
                     }
                 },
                 Итоговая_стоимость_в_залоге = new СведенияОСтоимости()
@@ -204,12 +204,12 @@ namespace App.Payments
                     Включается = new СтоимостьОбъекта()
                     {
                         Балансовая_стоимость = DepositTotals.ItogBalancedInc,
-                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? DepositTotals.ItogoMarketPlaceInc : DepositTotals.ItogEstimatedInc
+                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? DepositTotals.ItogoMarketPlaceInc : DepositTotals.ItogEstimatedInc
                     },
                     Исключается = new СтоимостьОбъекта()
                     {
                         Балансовая_стоимость = DepositTotals.ItogBalancedExc,
-                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? DepositTotals.ItogoMarketPlaceExc : DepositTotals.ItogEstimatedExc
+                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? DepositTotals.ItogoMarketPlaceExc : DepositTotals.ItogEstimatedExc
                     }
                 },
             };
@@ -256,12 +256,12 @@ namespace App.Payments
                             Включается = new СтоимостьОбъекта()
                             {
                                 Балансовая_стоимость = i.ItogBalancedInc,
-                                Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceInc : i.ItogEstimatedInc
+                                Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceInc : i.ItogEstimatedInc
                             },
                             Исключается = new СтоимостьОбъекта()
                             {
                                 Балансовая_стоимость = i.ItogBalancedExc,
-                                Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceExc : i.ItogEstimatedExc
+                                Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceExc : i.ItogEstimatedExc
                             }
                         },
                         Категории_объектов = i.SubGroup.Select(ii => new Категория_объектов_КМ()
@@ -272,12 +272,12 @@ namespace App.Payments
                                 Включается = new СтоимостьОбъекта()
                                 {
                                     Балансовая_стоимость = ii.ItogBalancedInc,
-                                    Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceInc : ii.ItogEstimatedInc
+                                    Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceInc : ii.ItogEstimatedInc
                                 },
                                 Исключается = new СтоимостьОбъекта()
                                 {
                                     Балансовая_стоимость = ii.ItogBalancedExc,
-                                    Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceExc : ii.ItogEstimatedExc
+                                    Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceExc : ii.ItogEstimatedExc
                                 }
                             },
                             Подкатегории_объектов_КМ = ii.SubGroup.Select(iii => new Подкатегория_объектов_КМ()
@@ -288,12 +288,12 @@ namespace App.Payments
                                     Включается = new СтоимостьОбъекта()
                                     {
                                         Балансовая_стоимость = iii.ItogBalancedInc,
-                                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceInc : iii.ItogEstimatedInc
+                                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceInc : iii.ItogEstimatedInc
                                     },
                                     Исключается = new СтоимостьОбъекта()
                                     {
                                         Балансовая_стоимость = iii.ItogBalancedExc,
-                                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceExc : iii.ItogEstimatedExc
+                                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceExc : iii.ItogEstimatedExc
                                     }
                                 }
                             }).ToList()
@@ -304,12 +304,12 @@ namespace App.Payments
                         Включается = new СтоимостьОбъекта()
                         {
                             Балансовая_стоимость = ExtrafloatingAssets.ItogBalancedInc,
-                            Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ExtrafloatingAssets.ItogoMarketPlaceInc : ExtrafloatingAssets.ItogEstimatedInc
+                            Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ExtrafloatingAssets.ItogoMarketPlaceInc : ExtrafloatingAssets.ItogEstimatedInc
                         },
                         Исключается = new СтоимостьОбъекта()
                         {
                             Балансовая_стоимость = ExtrafloatingAssets.ItogBalancedExc,
-                            Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ExtrafloatingAssets.ItogoMarketPlaceExc : ExtrafloatingAssets.ItogEstimatedExc
+                            Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ExtrafloatingAssets.ItogoMarketPlaceExc : ExtrafloatingAssets.ItogEstimatedExc
                         }
                     }
                 },
@@ -324,12 +324,12 @@ namespace App.Payments
                             Включается = new СтоимостьОбъекта()
                             {
                                 Балансовая_стоимость = i.ItogBalancedInc,
-                                Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceInc : i.ItogEstimatedInc
+                                Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceInc : i.ItogEstimatedInc
                             },
                             Исключается = new СтоимостьОбъекта()
                             {
                                 Балансовая_стоимость = i.ItogBalancedExc,
-                                Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceExc : i.ItogEstimatedExc
+                                Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? i.ItogoMarketPlaceExc : i.ItogEstimatedExc
                             }
                         },
                         Категории_объектов = i.SubGroup.Select(ii => new Категория_объектов_КМ()
@@ -340,12 +340,12 @@ namespace App.Payments
                                 Включается = new СтоимостьОбъекта()
                                 {
                                     Балансовая_стоимость = ii.ItogBalancedInc,
-                                    Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceInc : ii.ItogEstimatedInc
+                                    Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceInc : ii.ItogEstimatedInc
                                 },
                                 Исключается = new СтоимостьОбъекта()
                                 {
                                     Балансовая_стоимость = ii.ItogBalancedExc,
-                                    Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceExc : ii.ItogEstimatedExc
+                                    Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? ii.ItogoMarketPlaceExc : ii.ItogEstimatedExc
                                 }
                             },
                             Подкатегории_объектов_КМ = ii.SubGroup.Select(iii => new Подкатегория_объектов_КМ()
@@ -356,12 +356,12 @@ namespace App.Payments
                                     Включается = new СтоимостьОбъекта()
                                     {
                                         Балансовая_стоимость = iii.ItogBalancedInc,
-                                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceInc : iii.ItogEstimatedInc
+                                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceInc : iii.ItogEstimatedInc
                                     },
                                     Исключается = new СтоимостьОбъекта()
                                     {
                                         Балансовая_стоимость = iii.ItogBalancedExc,
-                                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceExc : iii.ItogEstimatedExc
+                                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? iii.ItogoMarketPlaceExc : iii.ItogEstimatedExc
                                     }
                                 }
                             }).ToList()
@@ -372,12 +372,12 @@ namespace App.Payments
                         Включается = new СтоимостьОбъекта()
                         {
                             Балансовая_стоимость = FloatingAssets.ItogBalancedInc,
-                            Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? FloatingAssets.ItogoMarketPlaceInc : FloatingAssets.ItogEstimatedInc
+                            Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? FloatingAssets.ItogoMarketPlaceInc : FloatingAssets.ItogEstimatedInc
                         },
                         Исключается = new СтоимостьОбъекта()
                         {
                             Балансовая_стоимость = FloatingAssets.ItogBalancedExc,
-                            Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? FloatingAssets.ItogoMarketPlaceExc : FloatingAssets.ItogEstimatedExc
+                            Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? FloatingAssets.ItogoMarketPlaceExc : FloatingAssets.ItogEstimatedExc
                         }
                     }
                 },
@@ -386,12 +386,12 @@ namespace App.Payments
                     Включается = new СтоимостьОбъекта()
                     {
                         Балансовая_стоимость = AllItems.ItogBalancedInc,
-                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? AllItems.ItogoMarketPlaceInc : AllItems.ItogEstimatedInc
+                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? AllItems.ItogoMarketPlaceInc : AllItems.ItogEstimatedInc
                     },
                     Исключается = new СтоимостьОбъекта()
                     {
                         Балансовая_стоимость = AllItems.ItogBalancedExc,
-                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? AllItems.ItogoMarketPlaceExc : AllItems.ItogEstimatedExc
+                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? AllItems.ItogoMarketPlaceExc : AllItems.ItogEstimatedExc
                     }
                 },
                 Итоговая_стоимость_в_залоге = new СведенияОСтоимости()
@@ -399,12 +399,12 @@ namespace App.Payments
                     Включается = new СтоимостьОбъекта()
                     {
                         Балансовая_стоимость = DepositTotals.ItogBalancedInc,
-                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? DepositTotals.ItogoMarketPlaceInc : DepositTotals.ItogEstimatedInc
+                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? DepositTotals.ItogoMarketPlaceInc : DepositTotals.ItogEstimatedInc
                     },
                     Исключается = new СтоимостьОбъекта()
                     {
                         Балансовая_стоимость = DepositTotals.ItogBalancedExc,
-                        Рыночная_стоимость = Settings.Instance.TakeSoldPrice ? DepositTotals.ItogoMarketPlaceExc : DepositTotals.ItogEstimatedExc
+                        Рыночная_стоимость = OBVEVO.Common.Settings.Instance.TakeSoldPrice ? DepositTotals.ItogoMarketPlaceExc : DepositTotals.ItogEstimatedExc
                     }
                 },
             };
@@ -483,10 +483,10 @@ namespace App.Payments
                     oAssetsTotals.UnitExc = 0;
                 }
 
-                // When Settings.Instance.AVAT is off, the EXTRAFLOATING group is still calculated
+                // When OBVEVO.Common.Settings.Instance.AVAT is off, the EXTRAFLOATING group is still calculated
                 // but never added to the result. ExtrafloatingAssets then receives a list without
                 // that group.
-                if (!Settings.Instance.AVAT && oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.NDS))
+                if (!OBVEVO.Common.Settings.Instance.AVAT && oAssetsTotals.grpId == DBCommon.GetGuid(DBCommon.SystemItemGroups.NDS))
                 {
                     // Skipping at this point means the dropped group's subgroup work was already
                     // done and is thrown away.

@@ -3,7 +3,6 @@ using GARTARO.ReportPreviewPersonal.Report.Models;
 using GARTARO.ReportPreviewPersonal.Models;
 using OBVEVO.Data;
 using OBVEVO.Domain.ItemInfo;
-using OBVEVO.Domain.Procedure;
 using System.Collections.Generic;
 
 namespace App.Reports

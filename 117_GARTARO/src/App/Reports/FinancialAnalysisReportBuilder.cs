@@ -3,7 +3,6 @@ using GARTARO.ReportPreviewPersonal.Models;
 using GARTARO.ReportPreviewPersonal.Report.Models;
 using OBVEVO.Data;
 using OBVEVO.Domain.FA;
-using OBVEVO.Domain.Procedure;
 
 namespace App.Reports
 {

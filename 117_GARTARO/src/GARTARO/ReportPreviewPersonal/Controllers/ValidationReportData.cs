@@ -156,8 +156,8 @@ public class ValidationReportData
 
 
         // && binds tighter than ||, so each setting is paired only with its own procedure type.
-        if (Settings.Instance.ManReportRIShowProcedureDuration && reportModel.Тип_процедуры == "Реализация имущества" ||
-            Settings.Instance.ManReportUDShowProcedureDuration && reportModel.Тип_процедуры == "Умерший должник")
+        if (OBVEVO.Common.Settings.Instance.ManReportRIShowProcedureDuration && reportModel.Тип_процедуры == "Реализация имущества" ||
+            OBVEVO.Common.Settings.Instance.ManReportUDShowProcedureDuration && reportModel.Тип_процедуры == "Умерший должник")
         {
             validationInfos.AddValidationData(ManagerProcedureWasCompletedOrNotExtended(reportModel));
         }

@@ -1,7 +1,6 @@
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Data.BO.Mail;
-using OBVEVO.Data.ManagerProcedureFactory;
 using GARTARO.ReportPreviewPersonal.Report;
 using GARTARO.ReportPreviewPersonal.Report.Helpers;
 using System;
@@ -9,7 +8,6 @@ using System.Linq;
 using System.Data;
 using System.Collections.Generic;
 using OBVEVO.Domain.PersonalProperty;
-using OBVEVO.Data.Journal;
 using Interop.Datamart;
 using GARTARO.Debtor.Main.DebtorFamily.Data;
 using OBVEVO.Domain.DebtorFamily;

@@ -1,11 +1,9 @@
 using GARTARO.Domain.DebtorDebt;
 using GARTARO.NameDeclension.Core;
-using GARTARO.NameDeclension.Core.Enums;
 using GARTARO.PersonalProperty.Core;
 using GARTARO.PersonalProperty.Core.Interfaces;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.Managers;
 using OBVEVO.Domain.PersonalProperty;
 using GARTARO.ReportPreviewPersonal.Models;
 using GARTARO.ReportPreviewPersonal.Report.Models;

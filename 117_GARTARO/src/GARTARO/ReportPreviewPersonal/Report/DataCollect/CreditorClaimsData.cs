@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using OBVEVO.Data;
 using OBVEVO.Common;
 
-using GARTARO.PersonalProperty.Core.Flows;
 using GARTARO.PersonalProperty.Core.Interfaces;
 using GARTARO.ReportPreviewPersonal.Report.Models;
 
@@ -33,9 +32,9 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         private static List<QueueItem> GetQueue(ManagerProcedureDS.ManagerProcedureRow managerProcedureRow, DateTime reportDate)
         {
             RegistryTotalsArgs args = new RegistryTotalsArgs(managerProcedureRow.manager_id, managerProcedureRow.procedure_id, managerProcedureRow.deptor_id);
-            args.RegistryOff = Settings.Instance.ARegistryOff;
-            args.InitAdvancedQueue(Settings.Instance.AdvancedQueue1, Settings.Instance.AdvancedQueue2,
-                Settings.Instance.AdvancedQueue3, Settings.Instance.AdvancedQueue4);
+            args.RegistryOff = OBVEVO.Common.Settings.Instance.ARegistryOff;
+            args.InitAdvancedQueue(OBVEVO.Common.Settings.Instance.AdvancedQueue1, OBVEVO.Common.Settings.Instance.AdvancedQueue2,
+                OBVEVO.Common.Settings.Instance.AdvancedQueue3, OBVEVO.Common.Settings.Instance.AdvancedQueue4);
             return RegistryFacade.GetQueueTable(args, reportDate, false, managerProcedureRow.deptor_id, true);
         }
 

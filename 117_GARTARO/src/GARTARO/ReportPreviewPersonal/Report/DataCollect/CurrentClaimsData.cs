@@ -41,7 +41,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             // Исключим требования с неподтверждёнными списаниями
             ExcludeUnconfirmedClaims(ref notPaidClaims, manProcRow);
 
-            if (Settings.Instance.AGroupCreditorCurClaim)
+            if (OBVEVO.Common.Settings.Instance.AGroupCreditorCurClaim)
                 AddCurrentClaims(notPaidClaims, manProcRow, procedureId, ref notOutComeSumClaims, ref sum, ref sumPaid);
             else
                 AddCurrentClaimsNonGroup(notPaidClaims, ref notOutComeSumClaims, ref sum, ref sumPaid);
@@ -89,7 +89,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             ref decimal sum, ref decimal sumPaid, DateTime dateReport)
         {
             {
-                if (Settings.Instance.AGroupAward)
+                if (OBVEVO.Common.Settings.Instance.AGroupAward)
                 {
                     string patternTime = @"вознаграждение\sвременно(го|му)\sуправляюще(го|му).*";
                     string patternConcurs = @"вознаграждение\sконкурсно(го|му)\sуправляюще(го|му).*";

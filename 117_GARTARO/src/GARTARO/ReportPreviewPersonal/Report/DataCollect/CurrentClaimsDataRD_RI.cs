@@ -60,13 +60,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
 			// Fee merging runs before merging by creditor, so the second pass sees the already
 			// combined fee claims.
-			if (Settings.Instance.AGroupAward)
+			if (OBVEVO.Common.Settings.Instance.AGroupAward)
 			{
 				crdClaims = GroupReward(crdClaims);
 			}
 
 
-			if (Settings.Instance.AGroupCreditorCurClaim)
+			if (OBVEVO.Common.Settings.Instance.AGroupCreditorCurClaim)
 			{
 				crdClaims = GroupByCurCreditor(crdClaims);
 			}
@@ -127,13 +127,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
 			ClaimsMatch(crdClaims, iageCerts);
 
-			if (Settings.Instance.AGroupAward)
+			if (OBVEVO.Common.Settings.Instance.AGroupAward)
 			{
 				crdClaims = GroupReward(crdClaims);
 			}
 
 
-			if (Settings.Instance.AGroupCreditorCurClaim)
+			if (OBVEVO.Common.Settings.Instance.AGroupCreditorCurClaim)
 			{
 				crdClaims = GroupByCurCreditor(crdClaims);
 			}

@@ -1,4 +1,3 @@
-using GARTARO.Data.CS.ImportBankStatement.Model;
 using GARTARO.DBHelpers;
 using GARTARO.Debtor.Main.DebtorFamily.Data;
 using GARTARO.Debtor.Main.DebtorFamily.Helpers;
@@ -8,7 +7,6 @@ using GARTARO.PersonalProperty.Core.Interfaces;
 using GARTARO.ReportPreviewPersonal.Models;
 using GARTARO.ReportPreviewPersonal.Report.Helpers;
 using GARTARO.ReportPreviewPersonal.Report.Models;
-using GARTARO.SharpUtils.Extensions;
 using Newtonsoft.Json;
 using OBVEVO.Common;
 using OBVEVO.Data;
@@ -16,6 +14,7 @@ using OBVEVO.Data.BO;
 using OBVEVO.Domain.Debtor;
 using OBVEVO.Domain.DebtorFamily;
 using OBVEVO.Domain.DebtorFamily.Spouse;
+using Spouse = OBVEVO.Domain.Debtor.Spouse;
 using OBVEVO.Domain.Declension;
 using OBVEVO.Domain.PersonalProperty;
 using OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization;
@@ -1351,8 +1350,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             // Amounts are shown in thousands when the unit setting for this kind of procedure
             // (individual or not) is on. Example: 1234567.5 becomes "1234.568" instead of
             // "1234567.50".
-            if (DBCommon.ProcedureForPhysical(procedureId) && Settings.Instance.AIsUnitThousandPhysical ||
-                !DBCommon.ProcedureForPhysical(procedureId) && Settings.Instance.AIsUnitThousand)
+            if (DBCommon.ProcedureForPhysical(procedureId) && OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical ||
+                !DBCommon.ProcedureForPhysical(procedureId) && OBVEVO.Common.Settings.Instance.AIsUnitThousand)
             {
                 divider = 1000;
                 formatString = "{0:0.000}";
@@ -1461,8 +1460,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             
             // The buffer already knows whether the procedure is for an individual, so no database
             // lookup is needed for the unit choice.
-            if (dataBuffer.IsPhysical && Settings.Instance.AIsUnitThousandPhysical ||
-                !dataBuffer.IsPhysical && Settings.Instance.AIsUnitThousand)
+            if (dataBuffer.IsPhysical && OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical ||
+                !dataBuffer.IsPhysical && OBVEVO.Common.Settings.Instance.AIsUnitThousand)
             {
                 divider = 1000;
                 formatString = "{0:0.000}";
@@ -1575,8 +1574,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             // The unit rule is the same as for the balance, so income and balance use the same
             // scale.
-            if (DBCommon.ProcedureForPhysical(procedureId) && Settings.Instance.AIsUnitThousandPhysical ||
-                !DBCommon.ProcedureForPhysical(procedureId) && Settings.Instance.AIsUnitThousand)
+            if (DBCommon.ProcedureForPhysical(procedureId) && OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical ||
+                !DBCommon.ProcedureForPhysical(procedureId) && OBVEVO.Common.Settings.Instance.AIsUnitThousand)
             {
                 divider = 1000;
                 formatString = "{0:0.000}";
@@ -1608,8 +1607,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             string formatString = "{0:0.00}";
             
-            if (dataBuffer.IsPhysical && Settings.Instance.AIsUnitThousandPhysical ||
-                !dataBuffer.IsPhysical && Settings.Instance.AIsUnitThousand)
+            if (dataBuffer.IsPhysical && OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical ||
+                !dataBuffer.IsPhysical && OBVEVO.Common.Settings.Instance.AIsUnitThousand)
             {
                 divider = 1000;
                 formatString = "{0:0.000}";

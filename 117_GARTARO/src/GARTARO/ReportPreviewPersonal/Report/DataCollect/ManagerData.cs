@@ -8,7 +8,6 @@ using System;
 using OBVEVO.Domain.Procedures;
 using OBVEVO.Data;
 using GARTARO.ReportPreviewPersonal.Models;
-using GARTARO.ReportPreviewPersonal.Base.Reports.EFRSB;
 
 namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 {

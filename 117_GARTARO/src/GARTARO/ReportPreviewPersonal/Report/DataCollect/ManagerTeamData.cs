@@ -10,7 +10,6 @@ using System;
 using OBVEVO.Domain.Procedures;
 using OBVEVO.Data;
 using GARTARO.ReportPreviewPersonal.Models;
-using GARTARO.ReportPreviewPersonal.Base.Reports.EFRSB;
 using static OBVEVO.Data.ManagerProcedureTeamDS;
 
 namespace GARTARO.ReportPreviewPersonal.Report.DataCollect

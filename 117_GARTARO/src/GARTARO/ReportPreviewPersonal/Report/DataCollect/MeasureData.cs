@@ -151,7 +151,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             return listMeasures.ToArray();
         }
 
-        private static string GetInfoByIncomingMailOut(MailOutDS.MailOutRow mailOutRow, List<MailDS.MailInRow> listMailIn, DebtorData.DebtorFullInfo dataDebtor, DateTime dateReport)
+        private static string GetInfoByIncomingMailOut(MailOutDS.MailOutRow mailOutRow, List<MailDS.MailInRow> listMailIn, OBVEVO.Domain.Debtor.DebtorData.DebtorFullInfo dataDebtor, DateTime dateReport)
         {
             // Only replies linked to this letter by reply_id are taken; a reply with no receipt
             // date is kept, a dated one only if received on or before the report date.

@@ -26,52 +26,52 @@ namespace GARTARO.ReportPreviewPersonal.Report.Forms
         /// </summary>
         private void FormManagerReportSettings_Load(object sender, EventArgs e)
         {
-            cbNReport.Checked = Settings.Instance.ManReportNShowActionReportSection;
-            cbNMeetings.Checked = Settings.Instance.ManReportNShowCompleteMeetingsSection;
-            cbNCurrent.Checked = Settings.Instance.ManReportNShowCurrentClaimsSection;
-            cbNExprense.Checked = Settings.Instance.ManReportNShowExpenseSection;
-            cbNOther.Checked = Settings.Instance.ManReportNShowOtherDataSection;
-            cbNSubsidiary.Checked = Settings.Instance.ManReportNShowSubsidiarySection;
-            cbNMails.Checked = Settings.Instance.ManReportNShowMailsSection;
+            cbNReport.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowActionReportSection;
+            cbNMeetings.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowCompleteMeetingsSection;
+            cbNCurrent.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowCurrentClaimsSection;
+            cbNExprense.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowExpenseSection;
+            cbNOther.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowOtherDataSection;
+            cbNSubsidiary.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowSubsidiarySection;
+            cbNMails.Checked = OBVEVO.Common.Settings.Instance.ManReportNShowMailsSection;
 
-            cbKPReport.Checked = Settings.Instance.ManReportKPShowActionReportSection;
-            cbKPMeetings.Checked = Settings.Instance.ManReportKPShowCompleteMeetingsSection;
-            cbKPCurrent.Checked = Settings.Instance.ManReportKPShowCurrentClaimsSection;
-            cbKPOther.Checked = Settings.Instance.ManReportKPShowOtherDataSection;
-            cbKPMails.Checked = Settings.Instance.ManReportKPShowMailsSection;
-            cbKPExceptionsFromKM.Checked = Settings.Instance.ManReportKPShowExceptionsFromKMSection;
+            cbKPReport.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowActionReportSection;
+            cbKPMeetings.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowCompleteMeetingsSection;
+            cbKPCurrent.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowCurrentClaimsSection;
+            cbKPOther.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowOtherDataSection;
+            cbKPMails.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowMailsSection;
+            cbKPExceptionsFromKM.Checked = OBVEVO.Common.Settings.Instance.ManReportKPShowExceptionsFromKMSection;
 
-            cbRDReport.Checked = Settings.Instance.ManReportRDShowActionReportSection;
-            cbRDMeetins.Checked = Settings.Instance.ManReportRDShowCompleteMeetingsSection;
-            cbRDCurrent.Checked = Settings.Instance.ManReportRDShowCurrentClaimsSection;
-            cbRDExpense.Checked = Settings.Instance.ManReportRDShowExpenseSection;
-            cbRDOther.Checked = Settings.Instance.ManReportRDShowOtherDataSection;
-            cbRDMails.Checked = Settings.Instance.ManReportRDShowMailsSection;
+            cbRDReport.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowActionReportSection;
+            cbRDMeetins.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowCompleteMeetingsSection;
+            cbRDCurrent.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowCurrentClaimsSection;
+            cbRDExpense.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowExpenseSection;
+            cbRDOther.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowOtherDataSection;
+            cbRDMails.Checked = OBVEVO.Common.Settings.Instance.ManReportRDShowMailsSection;
 
-            cbRIReport.Checked = Settings.Instance.ManReportRIShowActionReportSection;
-            cbRIMeetings.Checked = Settings.Instance.ManReportRIShowCompleteMeetingsSection;
-            cbRICurrent.Checked = Settings.Instance.ManReportRIShowCurrentClaimsSection;
-            cbRILivingWage.Checked = Settings.Instance.ManReportRIShowLivingWageSection;
-            cbRIOther.Checked = Settings.Instance.ManReportRIShowOtherDataSection;
-            cbRIMails.Checked = Settings.Instance.ManReportRIShowMailsSection;
-            cbRIExceptionsFromKM.Checked = Settings.Instance.ManReportRIShowExceptionsFromKMSection;
+            cbRIReport.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowActionReportSection;
+            cbRIMeetings.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowCompleteMeetingsSection;
+            cbRICurrent.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowCurrentClaimsSection;
+            cbRILivingWage.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowLivingWageSection;
+            cbRIOther.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowOtherDataSection;
+            cbRIMails.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowMailsSection;
+            cbRIExceptionsFromKM.Checked = OBVEVO.Common.Settings.Instance.ManReportRIShowExceptionsFromKMSection;
 
-            cbUDReport.Checked = Settings.Instance.ManReportUDShowActionReportSection;
-            cbUDMeetings.Checked = Settings.Instance.ManReportUDShowCompleteMeetingsSection;
-            cbUDCurrent.Checked = Settings.Instance.ManReportUDShowCurrentClaimsSection;
-            cbUDLivingWage.Checked = Settings.Instance.ManReportUDShowLivingWageSection;
-            cbUDOther.Checked = Settings.Instance.ManReportUDShowOtherDataSection;
-            cbUDMails.Checked = Settings.Instance.ManReportUDShowMailsSection;
-            cbUDExceptionsFromKM.Checked = Settings.Instance.ManReportUDShowExceptionsFromKMSection;
+            cbUDReport.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowActionReportSection;
+            cbUDMeetings.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowCompleteMeetingsSection;
+            cbUDCurrent.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowCurrentClaimsSection;
+            cbUDLivingWage.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowLivingWageSection;
+            cbUDOther.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowOtherDataSection;
+            cbUDMails.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowMailsSection;
+            cbUDExceptionsFromKM.Checked = OBVEVO.Common.Settings.Instance.ManReportUDShowExceptionsFromKMSection;
 
-            cbODReport.Checked = Settings.Instance.ManReportODShowActionReportSection;
-            cbODMeetings.Checked = Settings.Instance.ManReportODShowCompleteMeetingsSection;
-            cbODCurrent.Checked = Settings.Instance.ManReportODShowCurrentClaimsSection;
-            cbODOther.Checked = Settings.Instance.ManReportODShowOtherDataSection;
-            cbODMails.Checked = Settings.Instance.ManReportODShowMailsSection;
-            cbODExceptionsFromKM.Checked = Settings.Instance.ManReportODShowExceptionsFromKMSection;
+            cbODReport.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowActionReportSection;
+            cbODMeetings.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowCompleteMeetingsSection;
+            cbODCurrent.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowCurrentClaimsSection;
+            cbODOther.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowOtherDataSection;
+            cbODMails.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowMailsSection;
+            cbODExceptionsFromKM.Checked = OBVEVO.Common.Settings.Instance.ManReportODShowExceptionsFromKMSection;
 
-            cbVUExtended.Checked = Settings.Instance.AdvancedVU;
+            cbVUExtended.Checked = OBVEVO.Common.Settings.Instance.AdvancedVU;
 
             // Images are assigned here at load rather than in the designer, because they come from
             // the shared IconList.
@@ -110,54 +110,54 @@ namespace GARTARO.ReportPreviewPersonal.Report.Forms
             // Each checkbox maps one-to-one to a Settings property, matching the order of the Load
             // handler. A checkbox added in the designer has to be added both here and in Load, or
             // its state is neither shown nor saved.
-            Settings.Instance.ManReportNShowActionReportSection = cbNReport.Checked;
-            Settings.Instance.ManReportNShowCompleteMeetingsSection = cbNMeetings.Checked;
-            Settings.Instance.ManReportNShowCurrentClaimsSection = cbNCurrent.Checked;
-            Settings.Instance.ManReportNShowExpenseSection = cbNExprense.Checked;
-            Settings.Instance.ManReportNShowOtherDataSection = cbNOther.Checked;
-            Settings.Instance.ManReportNShowSubsidiarySection = cbNSubsidiary.Checked;
-            Settings.Instance.ManReportNShowMailsSection = cbNMails.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportNShowActionReportSection = cbNReport.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportNShowCompleteMeetingsSection = cbNMeetings.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportNShowCurrentClaimsSection = cbNCurrent.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportNShowExpenseSection = cbNExprense.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportNShowOtherDataSection = cbNOther.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportNShowSubsidiarySection = cbNSubsidiary.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportNShowMailsSection = cbNMails.Checked;
 
-            Settings.Instance.ManReportKPShowActionReportSection = cbKPReport.Checked;
-            Settings.Instance.ManReportKPShowCompleteMeetingsSection = cbKPMeetings.Checked;
-            Settings.Instance.ManReportKPShowCurrentClaimsSection = cbKPCurrent.Checked;
-            Settings.Instance.ManReportKPShowOtherDataSection = cbKPOther.Checked;
-            Settings.Instance.ManReportKPShowMailsSection = cbKPMails.Checked;
-            Settings.Instance.ManReportKPShowExceptionsFromKMSection = cbKPExceptionsFromKM.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportKPShowActionReportSection = cbKPReport.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportKPShowCompleteMeetingsSection = cbKPMeetings.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportKPShowCurrentClaimsSection = cbKPCurrent.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportKPShowOtherDataSection = cbKPOther.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportKPShowMailsSection = cbKPMails.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportKPShowExceptionsFromKMSection = cbKPExceptionsFromKM.Checked;
 
-            Settings.Instance.ManReportRDShowActionReportSection = cbRDReport.Checked;
-            Settings.Instance.ManReportRDShowCompleteMeetingsSection = cbRDMeetins.Checked;
-            Settings.Instance.ManReportRDShowCurrentClaimsSection = cbRDCurrent.Checked;
-            Settings.Instance.ManReportRDShowExpenseSection = cbRDExpense.Checked;
-            Settings.Instance.ManReportRDShowOtherDataSection = cbRDOther.Checked;
-            Settings.Instance.ManReportRDShowMailsSection = cbRDMails.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRDShowActionReportSection = cbRDReport.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRDShowCompleteMeetingsSection = cbRDMeetins.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRDShowCurrentClaimsSection = cbRDCurrent.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRDShowExpenseSection = cbRDExpense.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRDShowOtherDataSection = cbRDOther.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRDShowMailsSection = cbRDMails.Checked;
 
-            Settings.Instance.ManReportRIShowActionReportSection = cbRIReport.Checked;
-            Settings.Instance.ManReportRIShowCompleteMeetingsSection = cbRIMeetings.Checked;
-            Settings.Instance.ManReportRIShowCurrentClaimsSection = cbRICurrent.Checked;
-            Settings.Instance.ManReportRIShowLivingWageSection = cbRILivingWage.Checked;
-            Settings.Instance.ManReportRIShowOtherDataSection = cbRIOther.Checked;
-            Settings.Instance.ManReportRIShowMailsSection = cbRIMails.Checked;
-            Settings.Instance.ManReportRIShowExceptionsFromKMSection = cbRIExceptionsFromKM.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRIShowActionReportSection = cbRIReport.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRIShowCompleteMeetingsSection = cbRIMeetings.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRIShowCurrentClaimsSection = cbRICurrent.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRIShowLivingWageSection = cbRILivingWage.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRIShowOtherDataSection = cbRIOther.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRIShowMailsSection = cbRIMails.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportRIShowExceptionsFromKMSection = cbRIExceptionsFromKM.Checked;
 
-            Settings.Instance.ManReportUDShowActionReportSection = cbUDReport.Checked;
-            Settings.Instance.ManReportUDShowCompleteMeetingsSection = cbUDMeetings.Checked;
-            Settings.Instance.ManReportUDShowCurrentClaimsSection = cbUDCurrent.Checked;
-            Settings.Instance.ManReportUDShowLivingWageSection = cbUDLivingWage.Checked;
-            Settings.Instance.ManReportUDShowOtherDataSection = cbUDOther.Checked;
-            Settings.Instance.ManReportUDShowMailsSection = cbUDMails.Checked;
-            Settings.Instance.ManReportUDShowExceptionsFromKMSection = cbUDExceptionsFromKM.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportUDShowActionReportSection = cbUDReport.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportUDShowCompleteMeetingsSection = cbUDMeetings.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportUDShowCurrentClaimsSection = cbUDCurrent.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportUDShowLivingWageSection = cbUDLivingWage.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportUDShowOtherDataSection = cbUDOther.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportUDShowMailsSection = cbUDMails.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportUDShowExceptionsFromKMSection = cbUDExceptionsFromKM.Checked;
 
-            Settings.Instance.ManReportODShowActionReportSection = cbODReport.Checked;
-            Settings.Instance.ManReportODShowCompleteMeetingsSection = cbODMeetings.Checked;
-            Settings.Instance.ManReportODShowCurrentClaimsSection = cbODCurrent.Checked;
-            Settings.Instance.ManReportODShowOtherDataSection = cbODOther.Checked;
-            Settings.Instance.ManReportODShowMailsSection = cbODMails.Checked;
-            Settings.Instance.ManReportODShowExceptionsFromKMSection = cbODExceptionsFromKM.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportODShowActionReportSection = cbODReport.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportODShowCompleteMeetingsSection = cbODMeetings.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportODShowCurrentClaimsSection = cbODCurrent.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportODShowOtherDataSection = cbODOther.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportODShowMailsSection = cbODMails.Checked;
+            OBVEVO.Common.Settings.Instance.ManReportODShowExceptionsFromKMSection = cbODExceptionsFromKM.Checked;
 
             // The VU tab has only this single option, and it is stored under a setting outside the
             // ManReport naming.
-            Settings.Instance.AdvancedVU = cbVUExtended.Checked;
+            OBVEVO.Common.Settings.Instance.AdvancedVU = cbVUExtended.Checked;
 
             // The usage statistic is sent only when the user confirms with OK, after the settings
             // have been assigned.

@@ -32,13 +32,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.Helpers
             {
                 ProcedureTypeName = ProcedureBO.GetProcedureName(manProcRow.procedure_id),
                 PrintReportDate = XMLModelDateHelper.GetDateString(DateTime.Now),
-                ExtendedForm = Common.Settings.Instance.AdvancedVU,
+                ExtendedForm = OBVEVO.Common.Settings.Instance.AdvancedVU,
                 DebtorIndividual = debtorIndividual,
-                TypicalManagerReportFormRD = Common.Settings.Instance.ATypicalManagerReportFormRD,
-                TypicalManagerReportFormRI = Common.Settings.Instance.ATypicalManagerReportFormRI,
-                ShowProcedureContinueHistory = Common.Settings.Instance.AShowProcedureContinueHistory,
-                DashesInTablesReportAuIfEmpty = Common.Settings.Instance.DashesInTablesReportAuIfEmpty,
-                FontSettings = JsonConvert.SerializeObject(Common.Settings.Instance.ReportPreviewFont)
+                TypicalManagerReportFormRD = OBVEVO.Common.Settings.Instance.ATypicalManagerReportFormRD,
+                TypicalManagerReportFormRI = OBVEVO.Common.Settings.Instance.ATypicalManagerReportFormRI,
+                ShowProcedureContinueHistory = OBVEVO.Common.Settings.Instance.AShowProcedureContinueHistory,
+                DashesInTablesReportAuIfEmpty = OBVEVO.Common.Settings.Instance.DashesInTablesReportAuIfEmpty,
+                FontSettings = JsonConvert.SerializeObject(OBVEVO.Common.Settings.Instance.ReportPreviewFont)
             };
             
             // Both counts are read even when the first is already positive; either one being above
@@ -48,7 +48,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.Helpers
             settings.KMObjectsExists = crmPKM > 0 || crmDebts > 0;
 
             //Не отображать формы требований в реестр
-            settings.ShowQuotaClaims = Common.Settings.Instance.ARegistryOff;
+            settings.ShowQuotaClaims = OBVEVO.Common.Settings.Instance.ARegistryOff;
             
             // Matching uses the lowercased procedure name, so any other name leaves
             // OtherDataSettings unset.
@@ -59,12 +59,12 @@ namespace GARTARO.ReportPreviewPersonal.Report.Helpers
                     // options, unlike the other two cases.
                     settings.OtherDataSettings = new OtherDataRD()
                     {
-                        ShowMaritalStatusDebtor = Common.Settings.Instance.ManReportRDShowMaritalStatusDebtor,
-                        ShowExpenseSection = Common.Settings.Instance.ManReportRDShowExpenseSection,
-                        ShowActionReportSection = Common.Settings.Instance.ManReportRDShowActionReportSection,
-                        ShowCompleteMeetingsSection = Common.Settings.Instance.ManReportRDShowCompleteMeetingsSection,
-                        ShowMailsSection = Common.Settings.Instance.ManReportRDShowMailsSection,
-                        ShowOtherDataSection = Common.Settings.Instance.ManReportRDShowOtherDataSection,
+                        ShowMaritalStatusDebtor = OBVEVO.Common.Settings.Instance.ManReportRDShowMaritalStatusDebtor,
+                        ShowExpenseSection = OBVEVO.Common.Settings.Instance.ManReportRDShowExpenseSection,
+                        ShowActionReportSection = OBVEVO.Common.Settings.Instance.ManReportRDShowActionReportSection,
+                        ShowCompleteMeetingsSection = OBVEVO.Common.Settings.Instance.ManReportRDShowCompleteMeetingsSection,
+                        ShowMailsSection = OBVEVO.Common.Settings.Instance.ManReportRDShowMailsSection,
+                        ShowOtherDataSection = OBVEVO.Common.Settings.Instance.ManReportRDShowOtherDataSection,
                     };
                     break;
                 // The property sale and deceased debtor cases set the same option set, each from
@@ -72,33 +72,33 @@ namespace GARTARO.ReportPreviewPersonal.Report.Helpers
                 case "реализация имущества":
                     settings.OtherDataSettings = new OtherDataRI()
                     {
-                        ShowProcedureDuration = Common.Settings.Instance.ManReportRIShowProcedureDuration,
-                        ShowMaritalStatusDebtor = Common.Settings.Instance.ManReportRIShowMaritalStatusDebtor,
-                        ShowDebtorBankCards = Common.Settings.Instance.ManReportRIShowDebtorBankCards,
-                        ShowReceiptsToMainAccount = Common.Settings.Instance.ManReportRIShowReceiptsToMainAccount,
-                        ShowCashReceipts = Common.Settings.Instance.ManReportRIShowCashReceipts,
-                        ShowLivingWageSection = Common.Settings.Instance.ManReportRIShowLivingWageSection,
-                        ShowCostsOfProcedure = Common.Settings.Instance.ManReportRIShowCostsOfProcedure,
-                        ShowActionReportSection = Common.Settings.Instance.ManReportRIShowActionReportSection,
-                        ShowCompleteMeetingsSection = Common.Settings.Instance.ManReportRIShowCompleteMeetingsSection,
-                        ShowMailsSection = Common.Settings.Instance.ManReportRIShowMailsSection,
-                        ShowOtherDataSection = Common.Settings.Instance.ManReportRIShowOtherDataSection
+                        ShowProcedureDuration = OBVEVO.Common.Settings.Instance.ManReportRIShowProcedureDuration,
+                        ShowMaritalStatusDebtor = OBVEVO.Common.Settings.Instance.ManReportRIShowMaritalStatusDebtor,
+                        ShowDebtorBankCards = OBVEVO.Common.Settings.Instance.ManReportRIShowDebtorBankCards,
+                        ShowReceiptsToMainAccount = OBVEVO.Common.Settings.Instance.ManReportRIShowReceiptsToMainAccount,
+                        ShowCashReceipts = OBVEVO.Common.Settings.Instance.ManReportRIShowCashReceipts,
+                        ShowLivingWageSection = OBVEVO.Common.Settings.Instance.ManReportRIShowLivingWageSection,
+                        ShowCostsOfProcedure = OBVEVO.Common.Settings.Instance.ManReportRIShowCostsOfProcedure,
+                        ShowActionReportSection = OBVEVO.Common.Settings.Instance.ManReportRIShowActionReportSection,
+                        ShowCompleteMeetingsSection = OBVEVO.Common.Settings.Instance.ManReportRIShowCompleteMeetingsSection,
+                        ShowMailsSection = OBVEVO.Common.Settings.Instance.ManReportRIShowMailsSection,
+                        ShowOtherDataSection = OBVEVO.Common.Settings.Instance.ManReportRIShowOtherDataSection
                     };
                     break;
                 case "умерший должник":
                     settings.OtherDataSettings = new OtherDataUD()
                     {
-                        ShowProcedureDuration = Common.Settings.Instance.ManReportUDShowProcedureDuration,
-                        ShowMaritalStatusDebtor = Common.Settings.Instance.ManReportUDShowMaritalStatusDebtor,
-                        ShowDebtorBankCards = Common.Settings.Instance.ManReportUDShowDebtorBankCards,
-                        ShowReceiptsToMainAccount = Common.Settings.Instance.ManReportUDShowReceiptsToMainAccount,
-                        ShowCashReceipts = Common.Settings.Instance.ManReportUDShowCashReceipts,
-                        ShowLivingWageSection = Common.Settings.Instance.ManReportUDShowLivingWageSection,
-                        ShowCostsOfProcedure = Common.Settings.Instance.ManReportUDShowCostsOfProcedure,
-                        ShowActionReportSection = Common.Settings.Instance.ManReportUDShowActionReportSection,
-                        ShowCompleteMeetingsSection = Common.Settings.Instance.ManReportUDShowCompleteMeetingsSection,
-                        ShowMailsSection = Common.Settings.Instance.ManReportUDShowMailsSection,
-                        ShowOtherDataSection = Common.Settings.Instance.ManReportUDShowOtherDataSection
+                        ShowProcedureDuration = OBVEVO.Common.Settings.Instance.ManReportUDShowProcedureDuration,
+                        ShowMaritalStatusDebtor = OBVEVO.Common.Settings.Instance.ManReportUDShowMaritalStatusDebtor,
+                        ShowDebtorBankCards = OBVEVO.Common.Settings.Instance.ManReportUDShowDebtorBankCards,
+                        ShowReceiptsToMainAccount = OBVEVO.Common.Settings.Instance.ManReportUDShowReceiptsToMainAccount,
+                        ShowCashReceipts = OBVEVO.Common.Settings.Instance.ManReportUDShowCashReceipts,
+                        ShowLivingWageSection = OBVEVO.Common.Settings.Instance.ManReportUDShowLivingWageSection,
+                        ShowCostsOfProcedure = OBVEVO.Common.Settings.Instance.ManReportUDShowCostsOfProcedure,
+                        ShowActionReportSection = OBVEVO.Common.Settings.Instance.ManReportUDShowActionReportSection,
+                        ShowCompleteMeetingsSection = OBVEVO.Common.Settings.Instance.ManReportUDShowCompleteMeetingsSection,
+                        ShowMailsSection = OBVEVO.Common.Settings.Instance.ManReportUDShowMailsSection,
+                        ShowOtherDataSection = OBVEVO.Common.Settings.Instance.ManReportUDShowOtherDataSection
                     };
                     break;
             }

@@ -1,4 +1,3 @@
-using GARTARO.ReportPreviewPersonal.WordAdapter;
 using log4net;
 using Newtonsoft.Json;
 using OBVEVO.Data.BO;

@@ -1,12 +1,6 @@
 using OBVEVO.Domain.Converters.JsonConverters;
 using OBVEVO.Domain.FA;
-using OBVEVO.Domain.MortgageCollateral;
 using OBVEVO.Domain.PersonalProperty;
-using OBVEVO.Domain.ProceedingsRi;
-using OBVEVO.Domain.ProceedingsUd;
-using OBVEVO.Domain.Property;
-using OBVEVO.Domain.Property.Objects;
-using OBVEVO.Domain.Subsidiary;
 
 namespace GARTARO.ReportPreviewPersonal.Report.Models
 {
