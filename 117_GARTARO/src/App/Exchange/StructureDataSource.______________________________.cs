@@ -9,7 +9,7 @@ namespace App.Exchange
 {
 	internal class ClaimHistoryEntry
 	{
-		public static GARTARO.Data.CS.ManagerProcedure.Report.Models.СведенияОРеестреТребованийКредиторов BuildReportFromProcedure(OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow procedure, bool isThousand, DateTime date)
+		public static GARTARO.ReportPreviewPersonal.Report.Models.СведенияОРеестреТребованийКредиторов BuildReportFromProcedure(OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow procedure, bool isThousand, DateTime date)
 		{
 			CreditorClaimLoader loader = new CreditorClaimLoader(OBVEVO.Data.DB.g_Connection);
 			bool isRd = OBVEVO.Data.DBCommon.GetProcedureType(procedure.procedure_id, null) == OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring;
@@ -22,13 +22,13 @@ namespace App.Exchange
 			list = MergeClaimGroups(list);
 			list = SortByNumberLine(list);
 			List<ClaimSummary> list4 = BuildGroups(list);
-			return new GARTARO.Data.CS.ManagerProcedure.Report.Models.СведенияОРеестреТребованийКредиторов
+			return new GARTARO.ReportPreviewPersonal.Report.Models.СведенияОРеестреТребованийКредиторов
 			{
 				Список_требований_кредиторов = BuildRows(list4, isThousand)
 			};
 		}
 
-		public static GARTARO.Data.CS.ManagerProcedure.Report.Models.СведенияОРеестреТребованийКредиторов BuildReportFromBuffer(GARTARO.ReportPreviewPersonal.Models.ManagerReportPreviewDataBuffer buffer, DateTime date)
+		public static GARTARO.ReportPreviewPersonal.Report.Models.СведенияОРеестреТребованийКредиторов BuildReportFromBuffer(GARTARO.ReportPreviewPersonal.Models.ManagerReportPreviewDataBuffer buffer, DateTime date)
 		{
 			List<ClaimExchange> list;
 			List<PaymentHistory> list2;
@@ -46,7 +46,7 @@ namespace App.Exchange
 			list = MergeClaimGroups(list);
 			list = SortByNumberLine(list);
 			list4 = BuildGroups(list);
-			return new GARTARO.Data.CS.ManagerProcedure.Report.Models.СведенияОРеестреТребованийКредиторов
+			return new GARTARO.ReportPreviewPersonal.Report.Models.СведенияОРеестреТребованийКредиторов
 			{
 				Список_требований_кредиторов = BuildRows(list4, buffer.IsThousand)
 			};

@@ -76,22 +76,22 @@ namespace GARTARO.ReportPreviewPersonal.Report
                     Схема = OBVEVO.Common.Settings.Instance.PRODUCT_VERSION_FULL,
                     Дата_отчета = XMLModelDateHelper.GetDateString(newDateReport),
                     Арбитражный_управляющий = ManagerData.Collect(manProcRow),
-                    Должник = WithProcessTimeStatistics(() => DebtorData.Collect(manProcRow, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.customReportParam5),
+                    Должник = WithProcessTimeStatistics(() => DebtorData.Collect(manProcRow, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.DebtorDataCollection),
                     Судебное_дело = CourtCaseData.Collect(manProcRow, newDateReport),
                     Привлеченные_специалисты = ManagerTeamData.Collect(manProcRow.manproc_id, newDateReport),
                     Жалобы_На_Действия_АУ = AppealData.Collect(manProcRow, newDateReport),
-                    Информация_о_мерах = WithProcessTimeStatistics(() => MeasureData.Collect(manProcRow, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.customReportParam6),
+                    Информация_о_мерах = WithProcessTimeStatistics(() => MeasureData.Collect(manProcRow, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.MeasureDataCollection),
                     Реестродержатель = RegistryHolderData.Collect(manProcRow),
                     Собрания = MeetingReportBuilder.CreateReport(manProcRow, debtor, newDateReport),
                     Иная_информация = !manProcRow.IsdescriptionNull() ? manProcRow.description : string.Empty,
-                    Формирование_реестра = WithProcessTimeStatistics(() => RegistryInfoData.Collect(manProcRow, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.customReportParam1),
+                    Формирование_реестра = WithProcessTimeStatistics(() => RegistryInfoData.Collect(manProcRow, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.RegistryInfoDataCollection),
                     Отчет_по_мероприятиям = ReportBuilder.LoadReports(manProcRow.manproc_id, newDateReport),
                     Расходы_на_процедуру = ProcedureExpenseBuilder.BuildProcedureExpenses(manProcRow, newDateReport),
                     Суммы_указаны_в = GenerationParametersReportHelper.GetCostUnits(physical),
                     Расширенная_форма = OBVEVO.Common.Settings.Instance.AdvancedVU,
                     Тип_процедуры = proceduretype,
                     Сведения_о_процедуре = new Сведения_о_процедуре(),
-                    Сведения_о_текущих_требованиях = WithProcessTimeStatistics(() => CurrentClaimsDataRD_RI.Collect(manProcRow, isThousand, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.customReportParam2),
+                    Сведения_о_текущих_требованиях = WithProcessTimeStatistics(() => CurrentClaimsDataRD_RI.Collect(manProcRow, isThousand, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.CurrentClaimsDataCollection),
                     Корреспонденция = CorrespondenceReportBuilder.BuildFromProcedure(manProcRow, newDateReport),
                     Приложения_к_отчету = AttachedDocumentProvider.GetAttachedDocuments(manProcRow, newDateReport),
                     Исполняющий_обязанности = manProcRow.is_iomanager
@@ -107,7 +107,7 @@ namespace GARTARO.ReportPreviewPersonal.Report
                     case "Реструктуризация долгов":
                         // Creditor claims use the same builder and the same timing key (param3) in
                         // all three branches.
-                        report.Сведения_о_требованиях_кредиторов = WithProcessTimeStatistics(() => ClaimHistoryEntry.BuildReportFromProcedure(manProcRow, isThousand, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.customReportParam3);
+                        report.Сведения_о_требованиях_кредиторов = WithProcessTimeStatistics(() => ClaimHistoryEntry.BuildReportFromProcedure(manProcRow, isThousand, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.CreditorClaimsDataCollection);
 
                         // РД
                         var proceduresRD = new ПроцедураРД
@@ -125,7 +125,7 @@ namespace GARTARO.ReportPreviewPersonal.Report
 
                     // Property sale fills only Процедура_РИ.
                     case "Реализация имущества":
-                        report.Сведения_о_требованиях_кредиторов = WithProcessTimeStatistics(() => ClaimHistoryEntry.BuildReportFromProcedure(manProcRow, isThousand, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.customReportParam3);
+                        report.Сведения_о_требованиях_кредиторов = WithProcessTimeStatistics(() => ClaimHistoryEntry.BuildReportFromProcedure(manProcRow, isThousand, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.CreditorClaimsDataCollection);
 
                         // РИ
                         var proceduresRI = new ПроцедураРИ
@@ -152,7 +152,7 @@ namespace GARTARO.ReportPreviewPersonal.Report
                     // The deceased-debtor procedure has the same fields as property sale, plus the
                     // debtor's deregistration flag.
                     case "Умерший должник":
-                        report.Сведения_о_требованиях_кредиторов = WithProcessTimeStatistics(() => ClaimHistoryEntry.BuildReportFromProcedure(manProcRow, isThousand, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.customReportParam3);
+                        report.Сведения_о_требованиях_кредиторов = WithProcessTimeStatistics(() => ClaimHistoryEntry.BuildReportFromProcedure(manProcRow, isThousand, newDateReport), OBVEVO.Domain.ProcessTimeHelper.ProcessType.CreditorClaimsDataCollection);
 
                         // УД
                         var proceduresUD = new ПроцедураУД
