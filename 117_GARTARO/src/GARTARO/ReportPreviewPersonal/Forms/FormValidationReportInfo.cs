@@ -128,7 +128,7 @@ namespace GARTARO.ReportPreviewPersonal.Forms
                 // When the cancel button is hidden, closing the window must not cancel saving, so
                 // it falls back to skipping the report save.
                 GetValidationModel.ValidationReportAction = FormSettings.HideBtnCancelReportSavingProcess
-                    ? ValidationReportAction.SkipSaveReport
+                    ? ValidationReportAction.DontSavingReport
                     : ValidationReportAction.CancelReportSavingProcess;
             }
 

@@ -718,9 +718,9 @@ namespace GARTARO.ReportPreviewPersonal.Models
 
                     using (var cSqlConn = DbConnectionUtils.GetAndOpenConnectionByConfig())
                     {
-                        // Only the first sale-type assembly that is done or incomplete is kept. If
+                        // Only the first creditors' assembly that is done or incomplete is kept. If
                         // there is none, the field stays null and every read queries again.
-                        var data = AssemblyBO.GetFirstDoneOrIncompleteAssembly(ManProcId, AssemblyType.Реализация, cSqlConn);
+                        var data = AssemblyBO.GetFirstDoneOrIncompleteAssembly(ManProcId, AssemblyType.Creditors, cSqlConn);
                         _spFirstAssemblyRow = data.Assembly.FirstOrDefault();
                     }
 
