@@ -47,17 +47,17 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 AddCurrentClaimsNonGroup(notPaidClaims, ref notOutComeSumClaims, ref sum, ref sumPaid);
 
             var claimsQueues = new List<ТекущиеТребованияОчередь>();
-            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.QueueOne,
+            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.FirstQueue,
                 notOutComeSumClaims, manProcRow, procedureId, isThousand, dateReport));
-            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.QueueTwo,
+            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.SecondQueue,
                 notOutComeSumClaims, manProcRow, procedureId, isThousand, dateReport));
-            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.QueueThree,
+            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.ThirdQueue,
                 notOutComeSumClaims, manProcRow, procedureId, isThousand, dateReport));
-            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.QueueFour,
+            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.FourthQueue,
                 notOutComeSumClaims, manProcRow, procedureId, isThousand, dateReport));
             if (!isFizProcedure)
             {
-                claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.QueueFive,
+                claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.FifthQueue,
                     notOutComeSumClaims, manProcRow, procedureId, isThousand, dateReport));
             }
 

@@ -89,7 +89,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 // into the row, so later calls that receive this row see it too.
                 if (row.Ispayment_typeNull())
                 {
-                    row.payment_type = (long)DBCommon.PaymentType.FixedSum;
+                    row.payment_type = (int)DBCommon.PaymentType.FixedSum;
                 }
 
                 // Row amounts go into totals by type. Hourly payments go to the hourly total. A
@@ -281,7 +281,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 // buffered row.
                 if (row.Ispayment_typeNull())
                 {
-                    row.payment_type = (long)DBCommon.PaymentType.FixedSum;
+                    row.payment_type = (int)DBCommon.PaymentType.FixedSum;
                 }
 
                 // Hourly payments go to the hourly total. A bonus goes to quarterly, monthly or,
