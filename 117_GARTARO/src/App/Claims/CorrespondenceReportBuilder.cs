@@ -350,7 +350,7 @@ namespace App.Claims
                 // traffic police.
                 if (mailOut.Istype_requestNull())
                 {
-                    toWho = StringUtils.GetTextToPadezh(mailIn.sender, Padezh.Родительный);
+                    toWho = StringUtils.GetTextToPadezh(mailIn.sender, Padezh.Genitive);
                 }
                 else if (mailOut.type_request == GARTARO.Domain.TypeRequestEnum.Кредиторам.ToString())
                 {
@@ -362,12 +362,12 @@ namespace App.Claims
                     String DirectorFirstName = debtor.DirectorFirstName;
                     if (!String.IsNullOrEmpty(DirectorFirstName))
                     {
-                        toWho += ", " + GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(DirectorFirstName, Padezh.Родительный, false);
+                        toWho += ", " + GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(DirectorFirstName, Padezh.Genitive, false);
                     }
                 }
                 else
                 {
-                    toWho = StringUtils.GetTextToPadezh(mailIn.sender, Padezh.Родительный);
+                    toWho = StringUtils.GetTextToPadezh(mailIn.sender, Padezh.Genitive);
                 }
                 // Without a receipt date the report string is used as is; when that string is
                 // empty, a generic phrase naming the recipient is written instead.

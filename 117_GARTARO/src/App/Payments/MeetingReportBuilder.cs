@@ -139,7 +139,7 @@ namespace App.Payments
                 || procedureType == DBCommon.ManagerProcedureType.DeceasedDebtor)
             {
                 DeclensionFIOInfo declension = DebtorDeclension.GetNameDeclension(debtor, null, null);
-                declinedDebtorName = DeclensionUtils.GetFullName(declension, Padezh.Datels);
+                declinedDebtorName = DeclensionUtils.GetFullName(declension, Padezh.Dative);
             }
             else
             {
@@ -205,11 +205,11 @@ namespace App.Payments
                                             "комитета кредиторов";
                                     case InitiatorType.Creditor:
                                         return
-                                            MorpherDeclension.ExclusionWordsName
+                                            GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName
                                                 .GetFIOToPadezh(initiator.LastName
                                                     , initiator.FirstName
                                                     , initiator.MiddleName
-                                                    , Padezh.Datels
+                                                    , Padezh.Dative
                                                     , !(initiator.Sex ?? false));
                                     // Unknown initiators prefer the short name and fall back to
                                     // the full name when the short one is null or empty.
@@ -228,7 +228,7 @@ namespace App.Payments
                                                 DeclensionFIOInfo managerDeclension = ManagerDeclension.GetNameDeclension(manager);
                                                 managerName =
                                                     DeclensionUtils
-                                                        .GetFullName(managerDeclension, Padezh.Datels);
+                                                        .GetFullName(managerDeclension, Padezh.Dative);
                                             }
                                         }
 
@@ -420,7 +420,7 @@ namespace App.Payments
                 // the database variant.
                 declinedDebtorName = buffer.IsPhysical
                     ? DeclensionUtils.GetFullName(
-                        DebtorDeclension.GetNameDeclension(buffer.DebtorRow, null, connection), Padezh.Datels)
+                        DebtorDeclension.GetNameDeclension(buffer.DebtorRow, null, connection), Padezh.Dative)
                     : debtorName;
             }
 
@@ -472,11 +472,11 @@ namespace App.Payments
                                             "комитета кредиторов";
                                     case InitiatorType.Creditor:
                                         return
-                                            MorpherDeclension.ExclusionWordsName
+                                            GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName
                                                 .GetFIOToPadezh(initiator.LastName
                                                     , initiator.FirstName
                                                     , initiator.MiddleName
-                                                    , Padezh.Datels
+                                                    , Padezh.Dative
                                                     , !(initiator.Sex ?? false));
                                     case InitiatorType.Unknown:
                                         return
@@ -496,7 +496,7 @@ namespace App.Payments
                                                     ? null
                                                     : DeclensionUtils.GetFullName(
                                                         ManagerDeclension.GetNameDeclension(manager, managerConnection),
-                                                        Padezh.Datels);
+                                                        Padezh.Dative);
                                             }
                                         }
 

@@ -14,7 +14,7 @@ using OBVEVO.Data.BO;
 using OBVEVO.Domain.Debtor;
 using OBVEVO.Domain.DebtorFamily;
 using OBVEVO.Domain.DebtorFamily.Spouse;
-using Spouse = OBVEVO.Domain.Debtor.Spouse;
+using Spouse = OBVEVO.Domain.DebtorFamily.Spouse.Spouse;
 using OBVEVO.Domain.Declension;
 using OBVEVO.Domain.PersonalProperty;
 using OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization;
@@ -22,6 +22,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
+using static OBVEVO.Data.DBCommon;
 using static OBVEVO.Data.DeptorDS;
 
 namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
@@ -94,7 +95,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             }
 
             var debtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow);
-            debtor.НаименованиеРод = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Родительный);
+            debtor.НаименованиеРод = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Genitive);
 
             debtor.Юридический_адрес = GetAdressJ(debtorRow);
             // Spouses and children are null, not empty arrays, when there are none.
@@ -152,7 +153,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             using (var connection = DbConnectionUtils.GetAndOpenConnectionByConfig())
             {
                 var debtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow, null, connection);
-                debtor.НаименованиеРод = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Родительный);
+                debtor.НаименованиеРод = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Genitive);
             }
 
             debtor.Юридический_адрес = GetAdressJ(debtorRow);
@@ -297,11 +298,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             spouseXml.Фамилия = spose.LastName;
             spouseXml.Отчество = spose.MiddleName;
             spouseXml.ФИО_творительный_падеж =
-                MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
-                    GetFIO(spose), Padezh.Творительный, debtorSex);
+                GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
+                    GetFIO(spose), Padezh.Ablative, debtorSex);
             spouseXml.ФИО_родительный_падеж =
-                MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
-                    GetFIO(spose), Padezh.Родительный, debtorSex);
+                GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
+                    GetFIO(spose), Padezh.Genitive, debtorSex);
 
             spouseXml.Дата_смерти_супруга = spose.DeathDataEntry?.DeathDate;
 
@@ -682,8 +683,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 marriageContract.AppendFormat("{0} г. ",
                     (marriageContrDate == null ? safeDate : marriageContrDate.Value.ToShortDateString()));
                 marriageContract.AppendFormat("с {0}",
-                        MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
-                        spose.LastName, spose.FirstName, spose.MiddleName, Padezh.Творительный, debtorSex));
+                        GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
+                        spose.LastName, spose.FirstName, spose.MiddleName, Padezh.Ablative, debtorSex));
             }
             else
             {
@@ -692,8 +693,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 marriageContract.Append("Брачный договор, заключен ");
                 marriageContract.AppendFormat("{0} г. ", safeDate);
                 marriageContract.AppendFormat("с {0}",
-                      MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
-                      spose.LastName, spose.FirstName, spose.MiddleName, Padezh.Творительный, debtorSex));
+                      GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
+                      spose.LastName, spose.FirstName, spose.MiddleName, Padezh.Ablative, debtorSex));
             }
 
             return marriageContract.ToString();

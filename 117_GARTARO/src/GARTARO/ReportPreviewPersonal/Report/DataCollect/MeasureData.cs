@@ -174,7 +174,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     // director in genitive, anything else the reply's sender.
                     if (mailOutRow.Istype_requestNull())
                     {
-                        from = mailInRow.sender.GetTextToPadezh(Padezh.Родительный);
+                        from = mailInRow.sender.GetTextToPadezh(Padezh.Genitive);
                     }
                     else if (mailOutRow.type_request == 13.ToString())
                     {
@@ -185,11 +185,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         from = dataDebtor.ShortName;
                         var firsartNameDirector = dataDebtor.DirectorFirstName;
                         if (!string.IsNullOrEmpty(firsartNameDirector))
-                            from = from + ", " + firsartNameDirector.GetFIOToPadezh(Padezh.Родительный, false);
+                            from = from + ", " + firsartNameDirector.GetFIOToPadezh(Padezh.Genitive, false);
                     }
                     else
                     {
-                        from = mailInRow.sender.GetTextToPadezh(Padezh.Родительный);
+                        from = mailInRow.sender.GetTextToPadezh(Padezh.Genitive);
                     }
 
                     // An undated reply uses its own report text if present, otherwise a generic

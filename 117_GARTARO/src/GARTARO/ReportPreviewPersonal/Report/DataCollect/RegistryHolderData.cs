@@ -48,11 +48,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 // Despite the name, this field holds the name in the instrumental case (Tvor), as
                 // does the post below.
                 registryHolderFullNameImenit = managerDeclendedName
-                    .GetFullName(OBVEVO.Domain.Declension.Padezh.Tvor);
+                    .GetFullName(OBVEVO.Domain.Declension.Padezh.Ablative);
                 // The post stays empty when is_iomanager is set.
                 if (!manProcRow.is_iomanager)
                 {
-                    registryHolderPost = StringUtils.GetTextToPadezh(DBCommon.GetManagerTypeText(manProcRow.procedure_id).ToLower(), OBVEVO.Domain.Declension.Padezh.Tvor);
+                    registryHolderPost = StringUtils.GetTextToPadezh(DBCommon.GetManagerTypeText(manProcRow.procedure_id).ToLower(), OBVEVO.Domain.Declension.Padezh.Ablative);
                 }
 
                 // 0 selects the a_ address fields, 1 the h_ fields and 2 the single c_address
@@ -107,7 +107,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 {
                     registryHolderFullNameImenit =
                     GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName
-                    .GetFIOToPadezh(conRow.lastname, conRow.firstname, conRow.middlename, OBVEVO.Domain.Declension.Padezh.Tvor, !conRow.sex);
+                    .GetFIOToPadezh(conRow.lastname, conRow.firstname, conRow.middlename, OBVEVO.Domain.Declension.Padezh.Ablative, !conRow.sex);
                 }
                 else
                 {
@@ -192,10 +192,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     manRow.middlename,
                     manRow.lastname);
                 registryHolderFullNameImenit = managerDeclendedName
-                    .GetFullName(OBVEVO.Domain.Declension.Padezh.Tvor);
+                    .GetFullName(OBVEVO.Domain.Declension.Padezh.Ablative);
                 if (!dataBuffer.ManagerProcedureRow.is_iomanager)
                 {
-                    registryHolderPost = StringUtils.GetTextToPadezh(DBCommon.GetManagerTypeText(dataBuffer.ManagerProcedureRow.procedure_id).ToLower(), OBVEVO.Domain.Declension.Padezh.Tvor);
+                    registryHolderPost = StringUtils.GetTextToPadezh(DBCommon.GetManagerTypeText(dataBuffer.ManagerProcedureRow.procedure_id).ToLower(), OBVEVO.Domain.Declension.Padezh.Ablative);
                 }
 
                 switch (manRow.default_post_address)
@@ -246,8 +246,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 if (conRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person))
                 {
                     registryHolderFullNameImenit =
-                    MorpherDeclension.ExclusionWordsName
-                    .GetFIOToPadezh(conRow.lastname, conRow.firstname, conRow.middlename, OBVEVO.Domain.Declension.Padezh.Tvor, !conRow.sex);
+                    GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName
+                    .GetFIOToPadezh(conRow.lastname, conRow.firstname, conRow.middlename, OBVEVO.Domain.Declension.Padezh.Ablative, !conRow.sex);
                 }
                 else
                 {

@@ -26,5 +26,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.Models
         public DateTime? Брачный_договор_дата { get; set; }
 
         public string Брачный_договор_формулировка { get; set; }
+
+        public bool Текущий_супруг { get; set; }
     }
 }
