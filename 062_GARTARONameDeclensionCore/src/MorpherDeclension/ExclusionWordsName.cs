@@ -1,3 +1,4 @@
+using System.Linq;
 using GARTARO.NameDeclension.Core.Decliner;
 using OBVEVO.Domain.Declension;
 
@@ -15,6 +16,14 @@ namespace GARTARO.NameDeclension.Core.MorpherDeclension
         {
             if (string.IsNullOrWhiteSpace(fio)) return fio;
             return new PersonWithDbDecliner().GetDeclensionByFullName(fio, isFemale).GetFullName(padezh);
+        }
+
+        /// <summary>
+        /// ФИО по частям (пустые части пропускаются) в нужном падеже.
+        /// </summary>
+        public static string GetFIOToPadezh(string lastName, string firstName, string middleName, Padezh padezh, bool isFemale)
+        {
+            return GetFIOToPadezh(string.Join(" ", new[] { lastName, firstName, middleName }.Where(x => !string.IsNullOrWhiteSpace(x))), padezh, isFemale);
         }
     }
 }

@@ -70,7 +70,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 Наименование_без_предыдущего_ФИО = debtorRow.fullname,
 
                 ИНН = debtorRow.IsinnNull() ? null : debtorRow.inn,
-                ОКВЭД = debtorRow.IsokvedNull() ? null : debtorRow.okved,
+                ОКВЭД = debtorRow.IsokvedNull() ? null : Convert.ToString(debtorRow.okved),
                 Категория = debtorRow.IscategoryNull() ? null : debtorRow.category,
                 СНИЛС = debtorRow.IssnilsNull() ? null : debtorRow.snils,
                 Дата_рождения = debtorRow.Isdate_birthNull()
@@ -127,7 +127,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 Сокращенное_наименование = DeptorBO.GetShortDebtorName(debtorRow),
                 Наименование_без_предыдущего_ФИО = debtorRow.fullname,
                 ИНН = debtorRow.IsinnNull() ? null : debtorRow.inn,
-                ОКВЭД = debtorRow.IsokvedNull() ? null : debtorRow.okved,
+                ОКВЭД = debtorRow.IsokvedNull() ? null : Convert.ToString(debtorRow.okved),
                 Категория = debtorRow.IscategoryNull() ? null : debtorRow.category,
                 СНИЛС = debtorRow.IssnilsNull() ? null : debtorRow.snils,
                 Дата_рождения = debtorRow.Isdate_birthNull()
@@ -364,7 +364,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 return null;
             }
-            var children = dependents.Where(x => x.Relationship == RelationshipType.Dependent);
+            var children = dependents.Where(x => x.Relationship == RelationshipType.Child);
             if (children.Any())
             {
                 var childrenList = new List<Ребёнок>();
@@ -392,7 +392,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         {
             // Dependents are taken from the buffer; the rules are the same as for the database
             // source.
-            var children = dataBuffer.DebtorFamilies.Where(x => x.Relationship == RelationshipType.Dependent);
+            var children = dataBuffer.DebtorFamilies.Where(x => x.Relationship == RelationshipType.Child);
 
             if (children.Any())
             {
@@ -914,7 +914,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 var accountItem = AccountItem.GetAccountItemFromJson(item.ItemInfo);
 
-                if (accountItem.AccountItemSubGroup == AccountItemSubGroup.None &&
+                if (accountItem.AccountItemSubGroup == (int)AccountItem.CashSubGroup.CashInaccount &&
                     accountItem.DebtorAccountId != Guid.Empty)
                 {
                     accountItemsFull.Add(accountItem);
@@ -1009,7 +1009,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 var accountItem = AccountItem.GetAccountItemFromJson(item.ItemInfo);
 
-                if (accountItem.AccountItemSubGroup == AccountItemSubGroup.None &&
+                if (accountItem.AccountItemSubGroup == (int)AccountItem.CashSubGroup.CashInaccount &&
                     accountItem.DebtorAccountId != Guid.Empty)
                 {
                     accountItemsFull.Add(accountItem);
@@ -1110,7 +1110,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 var accountItem = AccountItem.GetAccountItemFromJson(item.ItemInfo);
 
-                if (accountItem.AccountItemSubGroup == AccountItemSubGroup.None &&
+                if (accountItem.AccountItemSubGroup == (int)AccountItem.CashSubGroup.CashInaccount &&
                     accountItem.DebtorAccountId != Guid.Empty)
                 {
                     accountItemsFull.Add(accountItem);
@@ -1214,7 +1214,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 var accountItem = AccountItem.GetAccountItemFromJson(item.ItemInfo);
 
-                if (accountItem.AccountItemSubGroup == AccountItemSubGroup.None &&
+                if (accountItem.AccountItemSubGroup == (int)AccountItem.CashSubGroup.CashInaccount &&
                     accountItem.DebtorAccountId != Guid.Empty)
                 {
                     accountItemsFull.Add(accountItem);
