@@ -38,7 +38,7 @@ namespace Complaints
                 var contact = ContactBO.GetById(procedure.contact_id).Contact.FirstOrDefault();
                 if (contact != null)
                 {
-                    result.Суд_родительный = StringUtils.GetTextToPadezh(contact.lastname, Padezh.Genitive);
+                    result.Суд_родительный = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contact.lastname, Padezh.Genitive);
                 }
             }
             return result;
@@ -63,7 +63,7 @@ namespace Complaints
             var contact = plan.ContactDsGetById(plan.ManagerProcedureRow.contact_id);
             if (contact != null)
             {
-                manPlan.Суд_родительный = StringUtils.GetTextToPadezh(contact.lastname, Padezh.Genitive);
+                manPlan.Суд_родительный = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contact.lastname, Padezh.Genitive);
             }
             return manPlan;
         }

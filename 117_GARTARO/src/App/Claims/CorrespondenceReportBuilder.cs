@@ -350,7 +350,7 @@ namespace App.Claims
                 // traffic police.
                 if (mailOut.Istype_requestNull())
                 {
-                    toWho = StringUtils.GetTextToPadezh(mailIn.sender, Padezh.Genitive);
+                    toWho = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(mailIn.sender, Padezh.Genitive);
                 }
                 else if (mailOut.type_request == GARTARO.Domain.TypeRequestEnum.Кредиторам.ToString())
                 {
@@ -367,7 +367,7 @@ namespace App.Claims
                 }
                 else
                 {
-                    toWho = StringUtils.GetTextToPadezh(mailIn.sender, Padezh.Genitive);
+                    toWho = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(mailIn.sender, Padezh.Genitive);
                 }
                 // Without a receipt date the report string is used as is; when that string is
                 // empty, a generic phrase naming the recipient is written instead.

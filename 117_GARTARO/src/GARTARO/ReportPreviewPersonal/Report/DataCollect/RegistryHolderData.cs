@@ -52,7 +52,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 // The post stays empty when is_iomanager is set.
                 if (!manProcRow.is_iomanager)
                 {
-                    registryHolderPost = StringUtils.GetTextToPadezh(DBCommon.GetManagerTypeText(manProcRow.procedure_id).ToLower(), OBVEVO.Domain.Declension.Padezh.Ablative);
+                    registryHolderPost = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DBCommon.GetManagerTypeText(manProcRow.procedure_id).ToLower(), OBVEVO.Domain.Declension.Padezh.Ablative);
                 }
 
                 // 0 selects the a_ address fields, 1 the h_ fields and 2 the single c_address
@@ -195,7 +195,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     .GetFullName(OBVEVO.Domain.Declension.Padezh.Ablative);
                 if (!dataBuffer.ManagerProcedureRow.is_iomanager)
                 {
-                    registryHolderPost = StringUtils.GetTextToPadezh(DBCommon.GetManagerTypeText(dataBuffer.ManagerProcedureRow.procedure_id).ToLower(), OBVEVO.Domain.Declension.Padezh.Ablative);
+                    registryHolderPost = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DBCommon.GetManagerTypeText(dataBuffer.ManagerProcedureRow.procedure_id).ToLower(), OBVEVO.Domain.Declension.Padezh.Ablative);
                 }
 
                 switch (manRow.default_post_address)
