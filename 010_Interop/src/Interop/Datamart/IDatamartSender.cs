@@ -604,6 +604,12 @@ namespace Interop.Datamart
         OnAcceptSettingsDataRP,
         SaveReportSettingManagerPatt,
         SectionOwnerPageMp,
-        Предложение_ВУ
+        Предложение_ВУ,
+        // 117 GARTARO.ReportPreviewPersonal: the sections its report windows send
+        DMStatisticSection_M_Restructurization_Info,
+        DMStatisticSection_WO_ManReport_AttachedDocs,
+        DMStatisticSection_WO_ManReport_AttachedDocumentDeleteAll,
+        DMStatisticSection_WO_ManReport_AttachedDocumentUpload,
+        FormReportsRPP
     }
 }
