@@ -1,6 +1,6 @@
 // Interim stand-in, not the program's code: 099's BackgroundRunnerController (with MassReportController,
-// CreditorSentController and GenerationReportAuPhysicalController, which it reaches) needs 117
-// GARTARO.ReportPreviewPersonal and VB 100 OBVEVO.Reports, which are not built yet, so those four files stay out of
+// CreditorSentController and GenerationReportAuPhysicalController, which it reaches) needs 117's ManagerReportData
+// (left out of 117's build) and VB 100 OBVEVO.Reports' ReportBO, which do not build yet, so those four files stay out of
 // the build. This class holds the members BackgroundRunner calls; each job ends in the runner's own
 // "not yet implemented" path. Delete this file and the csproj's Compile Remove lines once 117 and 100 are referenced.
 using System;
