@@ -609,6 +609,12 @@ namespace Interop.Datamart
         SB_ExportToAMA,
         SB_ExportToFile,
         SB_ImportFromFile,
-        SB_PrintPetition
+        SB_PrintPetition,
+        // 117 GARTARO.ReportPreviewPersonal: the sections its report windows send
+        DMStatisticSection_M_Restructurization_Info,
+        DMStatisticSection_WO_ManReport_AttachedDocs,
+        DMStatisticSection_WO_ManReport_AttachedDocumentDeleteAll,
+        DMStatisticSection_WO_ManReport_AttachedDocumentUpload,
+        FormReportsRPP
     }
 }

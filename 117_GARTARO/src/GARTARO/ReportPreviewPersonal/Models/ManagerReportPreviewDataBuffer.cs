@@ -1,7 +1,6 @@
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Data.BO.Mail;
-using OBVEVO.Data.ManagerProcedureFactory;
 using GARTARO.ReportPreviewPersonal.Report;
 using GARTARO.ReportPreviewPersonal.Report.Helpers;
 using System;
@@ -9,7 +8,6 @@ using System.Linq;
 using System.Data;
 using System.Collections.Generic;
 using OBVEVO.Domain.PersonalProperty;
-using OBVEVO.Data.Journal;
 using Interop.Datamart;
 using GARTARO.Debtor.Main.DebtorFamily.Data;
 using OBVEVO.Domain.DebtorFamily;
@@ -720,9 +718,9 @@ namespace GARTARO.ReportPreviewPersonal.Models
 
                     using (var cSqlConn = DbConnectionUtils.GetAndOpenConnectionByConfig())
                     {
-                        // Only the first sale-type assembly that is done or incomplete is kept. If
+                        // Only the first creditors' assembly that is done or incomplete is kept. If
                         // there is none, the field stays null and every read queries again.
-                        var data = AssemblyBO.GetFirstDoneOrIncompleteAssembly(ManProcId, AssemblyType.Реализация, cSqlConn);
+                        var data = AssemblyBO.GetFirstDoneOrIncompleteAssembly(ManProcId, AssemblyType.Creditors, cSqlConn);
                         _spFirstAssemblyRow = data.Assembly.FirstOrDefault();
                     }
 

@@ -41,23 +41,23 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             // Исключим требования с неподтверждёнными списаниями
             ExcludeUnconfirmedClaims(ref notPaidClaims, manProcRow);
 
-            if (Settings.Instance.AGroupCreditorCurClaim)
+            if (OBVEVO.Common.Settings.Instance.AGroupCreditorCurClaim)
                 AddCurrentClaims(notPaidClaims, manProcRow, procedureId, ref notOutComeSumClaims, ref sum, ref sumPaid);
             else
                 AddCurrentClaimsNonGroup(notPaidClaims, ref notOutComeSumClaims, ref sum, ref sumPaid);
 
             var claimsQueues = new List<ТекущиеТребованияОчередь>();
-            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.QueueOne,
+            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.FirstQueue,
                 notOutComeSumClaims, manProcRow, procedureId, isThousand, dateReport));
-            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.QueueTwo,
+            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.SecondQueue,
                 notOutComeSumClaims, manProcRow, procedureId, isThousand, dateReport));
-            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.QueueThree,
+            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.ThirdQueue,
                 notOutComeSumClaims, manProcRow, procedureId, isThousand, dateReport));
-            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.QueueFour,
+            claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.FourthQueue,
                 notOutComeSumClaims, manProcRow, procedureId, isThousand, dateReport));
             if (!isFizProcedure)
             {
-                claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.QueueFive,
+                claimsQueues.Add(GetClaimsByQueue(QueueRegistryCur.FifthQueue,
                     notOutComeSumClaims, manProcRow, procedureId, isThousand, dateReport));
             }
 
@@ -89,7 +89,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             ref decimal sum, ref decimal sumPaid, DateTime dateReport)
         {
             {
-                if (Settings.Instance.AGroupAward)
+                if (OBVEVO.Common.Settings.Instance.AGroupAward)
                 {
                     string patternTime = @"вознаграждение\sвременно(го|му)\sуправляюще(го|му).*";
                     string patternConcurs = @"вознаграждение\sконкурсно(го|му)\sуправляюще(го|му).*";

@@ -1,4 +1,3 @@
-using GARTARO.Data.CS.ImportBankStatement.Model;
 using GARTARO.DBHelpers;
 using GARTARO.Debtor.Main.DebtorFamily.Data;
 using GARTARO.Debtor.Main.DebtorFamily.Helpers;
@@ -8,7 +7,6 @@ using GARTARO.PersonalProperty.Core.Interfaces;
 using GARTARO.ReportPreviewPersonal.Models;
 using GARTARO.ReportPreviewPersonal.Report.Helpers;
 using GARTARO.ReportPreviewPersonal.Report.Models;
-using GARTARO.SharpUtils.Extensions;
 using Newtonsoft.Json;
 using OBVEVO.Common;
 using OBVEVO.Data;
@@ -16,6 +14,7 @@ using OBVEVO.Data.BO;
 using OBVEVO.Domain.Debtor;
 using OBVEVO.Domain.DebtorFamily;
 using OBVEVO.Domain.DebtorFamily.Spouse;
+using Spouse = OBVEVO.Domain.DebtorFamily.Spouse.Spouse;
 using OBVEVO.Domain.Declension;
 using OBVEVO.Domain.PersonalProperty;
 using OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization;
@@ -23,6 +22,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
+using static OBVEVO.Data.DBCommon;
 using static OBVEVO.Data.DeptorDS;
 
 namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
@@ -70,7 +70,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 Наименование_без_предыдущего_ФИО = debtorRow.fullname,
 
                 ИНН = debtorRow.IsinnNull() ? null : debtorRow.inn,
-                ОКВЭД = debtorRow.IsokvedNull() ? null : debtorRow.okved,
+                ОКВЭД = debtorRow.IsokvedNull() ? null : Convert.ToString(debtorRow.okved),
                 Категория = debtorRow.IscategoryNull() ? null : debtorRow.category,
                 СНИЛС = debtorRow.IssnilsNull() ? null : debtorRow.snils,
                 Дата_рождения = debtorRow.Isdate_birthNull()
@@ -95,7 +95,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             }
 
             var debtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow);
-            debtor.НаименованиеРод = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Родительный);
+            debtor.НаименованиеРод = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Genitive);
 
             debtor.Юридический_адрес = GetAdressJ(debtorRow);
             // Spouses and children are null, not empty arrays, when there are none.
@@ -127,7 +127,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 Сокращенное_наименование = DeptorBO.GetShortDebtorName(debtorRow),
                 Наименование_без_предыдущего_ФИО = debtorRow.fullname,
                 ИНН = debtorRow.IsinnNull() ? null : debtorRow.inn,
-                ОКВЭД = debtorRow.IsokvedNull() ? null : debtorRow.okved,
+                ОКВЭД = debtorRow.IsokvedNull() ? null : Convert.ToString(debtorRow.okved),
                 Категория = debtorRow.IscategoryNull() ? null : debtorRow.category,
                 СНИЛС = debtorRow.IssnilsNull() ? null : debtorRow.snils,
                 Дата_рождения = debtorRow.Isdate_birthNull()
@@ -153,7 +153,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             using (var connection = DbConnectionUtils.GetAndOpenConnectionByConfig())
             {
                 var debtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow, null, connection);
-                debtor.НаименованиеРод = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Родительный);
+                debtor.НаименованиеРод = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Genitive);
             }
 
             debtor.Юридический_адрес = GetAdressJ(debtorRow);
@@ -298,11 +298,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             spouseXml.Фамилия = spose.LastName;
             spouseXml.Отчество = spose.MiddleName;
             spouseXml.ФИО_творительный_падеж =
-                MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
-                    GetFIO(spose), Padezh.Творительный, debtorSex);
+                GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
+                    GetFIO(spose), Padezh.Ablative, debtorSex);
             spouseXml.ФИО_родительный_падеж =
-                MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
-                    GetFIO(spose), Padezh.Родительный, debtorSex);
+                GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
+                    GetFIO(spose), Padezh.Genitive, debtorSex);
 
             spouseXml.Дата_смерти_супруга = spose.DeathDataEntry?.DeathDate;
 
@@ -364,7 +364,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 return null;
             }
-            var children = dependents.Where(x => x.Relationship == RelationshipType.Dependent);
+            var children = dependents.Where(x => x.Relationship == RelationshipType.Child);
             if (children.Any())
             {
                 var childrenList = new List<Ребёнок>();
@@ -392,7 +392,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         {
             // Dependents are taken from the buffer; the rules are the same as for the database
             // source.
-            var children = dataBuffer.DebtorFamilies.Where(x => x.Relationship == RelationshipType.Dependent);
+            var children = dataBuffer.DebtorFamilies.Where(x => x.Relationship == RelationshipType.Child);
 
             if (children.Any())
             {
@@ -683,8 +683,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 marriageContract.AppendFormat("{0} г. ",
                     (marriageContrDate == null ? safeDate : marriageContrDate.Value.ToShortDateString()));
                 marriageContract.AppendFormat("с {0}",
-                        MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
-                        spose.LastName, spose.FirstName, spose.MiddleName, Padezh.Творительный, debtorSex));
+                        GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
+                        spose.LastName, spose.FirstName, spose.MiddleName, Padezh.Ablative, debtorSex));
             }
             else
             {
@@ -693,8 +693,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 marriageContract.Append("Брачный договор, заключен ");
                 marriageContract.AppendFormat("{0} г. ", safeDate);
                 marriageContract.AppendFormat("с {0}",
-                      MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
-                      spose.LastName, spose.FirstName, spose.MiddleName, Padezh.Творительный, debtorSex));
+                      GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(
+                      spose.LastName, spose.FirstName, spose.MiddleName, Padezh.Ablative, debtorSex));
             }
 
             return marriageContract.ToString();
@@ -914,7 +914,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 var accountItem = AccountItem.GetAccountItemFromJson(item.ItemInfo);
 
-                if (accountItem.AccountItemSubGroup == AccountItemSubGroup.None &&
+                if (accountItem.AccountItemSubGroup == (int)AccountItem.CashSubGroup.CashInaccount &&
                     accountItem.DebtorAccountId != Guid.Empty)
                 {
                     accountItemsFull.Add(accountItem);
@@ -1009,7 +1009,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 var accountItem = AccountItem.GetAccountItemFromJson(item.ItemInfo);
 
-                if (accountItem.AccountItemSubGroup == AccountItemSubGroup.None &&
+                if (accountItem.AccountItemSubGroup == (int)AccountItem.CashSubGroup.CashInaccount &&
                     accountItem.DebtorAccountId != Guid.Empty)
                 {
                     accountItemsFull.Add(accountItem);
@@ -1110,7 +1110,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 var accountItem = AccountItem.GetAccountItemFromJson(item.ItemInfo);
 
-                if (accountItem.AccountItemSubGroup == AccountItemSubGroup.None &&
+                if (accountItem.AccountItemSubGroup == (int)AccountItem.CashSubGroup.CashInaccount &&
                     accountItem.DebtorAccountId != Guid.Empty)
                 {
                     accountItemsFull.Add(accountItem);
@@ -1214,7 +1214,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 var accountItem = AccountItem.GetAccountItemFromJson(item.ItemInfo);
 
-                if (accountItem.AccountItemSubGroup == AccountItemSubGroup.None &&
+                if (accountItem.AccountItemSubGroup == (int)AccountItem.CashSubGroup.CashInaccount &&
                     accountItem.DebtorAccountId != Guid.Empty)
                 {
                     accountItemsFull.Add(accountItem);
@@ -1351,8 +1351,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             // Amounts are shown in thousands when the unit setting for this kind of procedure
             // (individual or not) is on. Example: 1234567.5 becomes "1234.568" instead of
             // "1234567.50".
-            if (DBCommon.ProcedureForPhysical(procedureId) && Settings.Instance.AIsUnitThousandPhysical ||
-                !DBCommon.ProcedureForPhysical(procedureId) && Settings.Instance.AIsUnitThousand)
+            if (DBCommon.ProcedureForPhysical(procedureId) && OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical ||
+                !DBCommon.ProcedureForPhysical(procedureId) && OBVEVO.Common.Settings.Instance.AIsUnitThousand)
             {
                 divider = 1000;
                 formatString = "{0:0.000}";
@@ -1461,8 +1461,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             
             // The buffer already knows whether the procedure is for an individual, so no database
             // lookup is needed for the unit choice.
-            if (dataBuffer.IsPhysical && Settings.Instance.AIsUnitThousandPhysical ||
-                !dataBuffer.IsPhysical && Settings.Instance.AIsUnitThousand)
+            if (dataBuffer.IsPhysical && OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical ||
+                !dataBuffer.IsPhysical && OBVEVO.Common.Settings.Instance.AIsUnitThousand)
             {
                 divider = 1000;
                 formatString = "{0:0.000}";
@@ -1575,8 +1575,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             // The unit rule is the same as for the balance, so income and balance use the same
             // scale.
-            if (DBCommon.ProcedureForPhysical(procedureId) && Settings.Instance.AIsUnitThousandPhysical ||
-                !DBCommon.ProcedureForPhysical(procedureId) && Settings.Instance.AIsUnitThousand)
+            if (DBCommon.ProcedureForPhysical(procedureId) && OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical ||
+                !DBCommon.ProcedureForPhysical(procedureId) && OBVEVO.Common.Settings.Instance.AIsUnitThousand)
             {
                 divider = 1000;
                 formatString = "{0:0.000}";
@@ -1608,8 +1608,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             string formatString = "{0:0.00}";
             
-            if (dataBuffer.IsPhysical && Settings.Instance.AIsUnitThousandPhysical ||
-                !dataBuffer.IsPhysical && Settings.Instance.AIsUnitThousand)
+            if (dataBuffer.IsPhysical && OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical ||
+                !dataBuffer.IsPhysical && OBVEVO.Common.Settings.Instance.AIsUnitThousand)
             {
                 divider = 1000;
                 formatString = "{0:0.000}";

@@ -151,7 +151,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             return listMeasures.ToArray();
         }
 
-        private static string GetInfoByIncomingMailOut(MailOutDS.MailOutRow mailOutRow, List<MailDS.MailInRow> listMailIn, DebtorData.DebtorFullInfo dataDebtor, DateTime dateReport)
+        private static string GetInfoByIncomingMailOut(MailOutDS.MailOutRow mailOutRow, List<MailDS.MailInRow> listMailIn, OBVEVO.Domain.Debtor.DebtorData.DebtorFullInfo dataDebtor, DateTime dateReport)
         {
             // Only replies linked to this letter by reply_id are taken; a reply with no receipt
             // date is kept, a dated one only if received on or before the report date.
@@ -174,7 +174,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     // director in genitive, anything else the reply's sender.
                     if (mailOutRow.Istype_requestNull())
                     {
-                        from = mailInRow.sender.GetTextToPadezh(Padezh.Родительный);
+                        from = mailInRow.sender.GetTextToPadezh(Padezh.Genitive);
                     }
                     else if (mailOutRow.type_request == 13.ToString())
                     {
@@ -185,11 +185,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         from = dataDebtor.ShortName;
                         var firsartNameDirector = dataDebtor.DirectorFirstName;
                         if (!string.IsNullOrEmpty(firsartNameDirector))
-                            from = from + ", " + firsartNameDirector.GetFIOToPadezh(Padezh.Родительный, false);
+                            from = from + ", " + firsartNameDirector.GetFIOToPadezh(Padezh.Genitive, false);
                     }
                     else
                     {
-                        from = mailInRow.sender.GetTextToPadezh(Padezh.Родительный);
+                        from = mailInRow.sender.GetTextToPadezh(Padezh.Genitive);
                     }
 
                     // An undated reply uses its own report text if present, otherwise a generic
