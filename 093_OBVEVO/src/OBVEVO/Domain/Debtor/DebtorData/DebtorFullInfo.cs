@@ -61,6 +61,13 @@ namespace OBVEVO.Domain.Debtor.DebtorData
 		public string FullNameGenetive { get; set; }
 
 		/// <summary>
+		/// The genitive full name under the name the report-string update (001) and the court-appeal report (085) read
+		/// it by reflection.
+		/// </summary>
+		[JsonIgnore]
+		public string полноеИмяРодПадеж => FullNameGenetive;
+
+		/// <summary>
 		/// Сокращенное имя должника в родительном падеже
 		/// </summary>
 		[JsonProperty("сокрИмяРодПадеж")]
