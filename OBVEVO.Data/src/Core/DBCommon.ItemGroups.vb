@@ -78,51 +78,75 @@ Partial Module DBCommon
         <CodeAndDescription("mcTransactionsCourt", "Сделки, оспариваемые в суде"), EnumGuid("{00000020-0000-0000-0000-000000000000}")>
         mcTransactionsCourt = 31
         ''' <summary>
-        ''' The groups the estate texts of the reports (100 KMObjectsText) pick their wording by; no
-        ''' system row stands for them in the schema. 32 is skipped: its id is mcTransactionsCourt's.
+        ''' The groups the document props dialog (FormChangeProps) offers or leaves out for the
+        ''' item-group variables: the rights of long-term lease, the project's other items, and the
+        ''' receivables by kind with the creditors' demands and the estate's composition; no system
+        ''' row stands for them in the schema.
         ''' </summary>
-        Pledge = 33
-        TransportRetraining = 34
-        OfficeEquipmentRetraining = 35
-        TechEquipmentRetraining = 36
-        Livestock = 37
-        Vehicles = 38
-        Stocks = 39
-        StocksOther = 40
-        RealEstateIncome = 41
-        RealEstateWealth = 42
-        RealEstatePledge = 43
-        TechEquipment = 44
-        Standing = 45
-        OfficeEquipment = 46
-        Transport_retraining = 47
-        BankDepositeAccounts = 48
+        <CodeAndDescription("LongTermLeaseholdOther", "Права долгосрочной аренды, прочие"), EnumGuid("{00000021-0000-0000-0000-000000000000}")>
+        LongTermLeaseholdOther = 32
+        <CodeAndDescription("ProjectOther", "Прочее"), EnumGuid("{00000022-0000-0000-0000-000000000000}")>
+        ProjectOther = 33
+        <CodeAndDescription("Current", "Текущая"), EnumGuid("{00000023-0000-0000-0000-000000000000}")>
+        Current = 34
+        <CodeAndDescription("CurrentSuspect", "Текущая, сомнительная"), EnumGuid("{00000024-0000-0000-0000-000000000000}")>
+        CurrentSuspect = 35
+        <CodeAndDescription("Suspect", "Сомнительная"), EnumGuid("{00000025-0000-0000-0000-000000000000}")>
+        Suspect = 36
+        <CodeAndDescription("Obviously", "Безнадежная"), EnumGuid("{00000026-0000-0000-0000-000000000000}")>
+        Obviously = 37
+        <CodeAndDescription("Doubtful", "Спорная"), EnumGuid("{00000027-0000-0000-0000-000000000000}")>
+        Doubtful = 38
+        <CodeAndDescription("CreditorDemand", "Требования кредиторов"), EnumGuid("{00000028-0000-0000-0000-000000000000}")>
+        CreditorDemand = 39
+        <CodeAndDescription("ConcursItemSost", "Состав конкурсной массы"), EnumGuid("{00000029-0000-0000-0000-000000000000}")>
+        ConcursItemSost = 40
+        ''' <summary>
+        ''' The groups the estate texts of the reports (100 KMObjectsText) pick their wording by; no
+        ''' system row stands for them in the schema. They follow the document props dialog's groups (32–40).
+        ''' </summary>
+        Pledge = 41
+        TransportRetraining = 42
+        OfficeEquipmentRetraining = 43
+        TechEquipmentRetraining = 44
+        Livestock = 45
+        Vehicles = 46
+        Stocks = 47
+        StocksOther = 48
+        RealEstateIncome = 49
+        RealEstateWealth = 50
+        RealEstatePledge = 51
+        TechEquipment = 52
+        Standing = 53
+        OfficeEquipment = 54
+        Transport_retraining = 55
+        BankDepositeAccounts = 56
         ''' <summary>
         ''' The citizen's receivables (the personal group 0000001C) and the groups the data-mart exposure
         ''' sorts the estate by (026 ProcedureExposureSource); no system row stands for the latter in the schema.
         ''' </summary>
         <CodeAndDescription("Receivables", "Дебиторская задолженность"), EnumGuid("{0000001C-0000-0000-0000-000000000000}")>
-        Receivables = 49
+        Receivables = 57
         <CodeAndDescription("ConditionallyEstate", "Недвижимое имущество (условно-ликвидное)")>
-        ConditionallyEstate = 50
+        ConditionallyEstate = 58
         <CodeAndDescription("SubconditionallyEstate", "Недвижимое имущество (подгруппа условно-ликвидного)")>
-        SubconditionallyEstate = 51
+        SubconditionallyEstate = 59
         <CodeAndDescription("IlliquidEstate", "Недвижимое имущество (неликвидное)")>
-        IlliquidEstate = 52
+        IlliquidEstate = 60
         <CodeAndDescription("SubIlliquidEstate", "Недвижимое имущество (подгруппа неликвидного)")>
-        SubIlliquidEstate = 53
+        SubIlliquidEstate = 61
         <CodeAndDescription("Illiquid", "Неликвидные")>
-        Illiquid = 54
+        Illiquid = 62
         <CodeAndDescription("ConditionallyLiquid", "Условно-ликвидные")>
-        ConditionallyLiquid = 55
+        ConditionallyLiquid = 63
         <CodeAndDescription("ApprovedExpenses", "Утвержденные расходы")>
-        ApprovedExpenses = 56
+        ApprovedExpenses = 64
         <CodeAndDescription("ConditionalReceivables", "Условная дебиторская задолженность")>
-        ConditionalReceivables = 57
+        ConditionalReceivables = 65
         <CodeAndDescription("AdditionalDocumentation", "Дополнительная документация")>
-        AdditionalDocumentation = 58
+        AdditionalDocumentation = 66
         <CodeAndDescription("AdditionalMaterials", "Дополнительные материалы")>
-        AdditionalMaterials = 59
+        AdditionalMaterials = 67
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>

@@ -1539,10 +1539,10 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 }
                 // Declined forms are used in the display name only; the raw codes are kept in the
                 // JSON.
-                string capital = string.IsNullOrEmpty(shares.capital) ? string.Empty : shares.capital.GetTextToPadezh(Declension.Padezh.Accusative);
+                string capital = string.IsNullOrEmpty(shares.capital) ? string.Empty : shares.capital.GetTextToPadezh(Declension::Padezh.Accusative);
                 // form_incorporation must be an integer index from 0 to 7 into forms. A missing or
                 // out-of-range value throws, and the whole import fails.
-                string formIncorporation = forms[int.Parse(shares.form_incorporation)].GetTextToPadezh(Declension.Padezh.Genitive);
+                string formIncorporation = forms[int.Parse(shares.form_incorporation)].GetTextToPadezh(Declension::Padezh.Genitive);
                 targetItem.name = string.Format("Доля в {0} {1} {2} ({3})", capital, formIncorporation, shares.name, shares.address.text);
                 targetItem.manproc_id = TargetManProc.manproc_id;
                 var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Shares);
@@ -1554,7 +1554,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 var comment = "Импортированные данные: {0} {1} {2} {3} {4} {5} {6} {7}";
                 targetItem.comment += string.Format(
                     comment,
-                    shares.capital_sum != string.Empty ? shares.capital.GetTextToPadezh(Declension.Padezh.Genitive) + " - " + shares.capital_sum : string.Empty,
+                    shares.capital_sum != string.Empty ? shares.capital.GetTextToPadezh(Declension::Padezh.Genitive) + " - " + shares.capital_sum : string.Empty,
                     shares.proportion_portion != string.Empty ? ", доля участия - " + shares.proportion_portion : string.Empty,
                     shares.proportion_nominal != string.Empty ? ", номинальная стоимость - " + shares.proportion_nominal : string.Empty,
                     shares.proportion_stock != string.Empty ? ", количество акций - " + shares.proportion_stock : string.Empty,
@@ -1646,7 +1646,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                     // the name.
                     var error = otherSecurities.person_released_security == string.Empty;
                     targetItem.name = otherSecurities.name + " " +
-                        otherSecurities.person_released_security.GetTextToPadezh(Declension.Padezh.Genitive);
+                        otherSecurities.person_released_security.GetTextToPadezh(Declension::Padezh.Genitive);
                     targetItem.manproc_id = TargetManProc.manproc_id;
                     var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities);
                     targetItem.group_id = groupId;
