@@ -103,50 +103,50 @@ Partial Module DBCommon
         ConcursItemSost = 40
         ''' <summary>
         ''' The groups the estate texts of the reports (100 KMObjectsText) pick their wording by; no
-        ''' system row stands for them in the schema. They follow the document props dialog's groups (32–40).
+        ''' system row stands for them in the schema. They follow the document props dialog's groups (32–40); 41 is skipped: its id is ConcursItemSost's.
         ''' </summary>
-        Pledge = 41
-        TransportRetraining = 42
-        OfficeEquipmentRetraining = 43
-        TechEquipmentRetraining = 44
-        Livestock = 45
-        Vehicles = 46
-        Stocks = 47
-        StocksOther = 48
-        RealEstateIncome = 49
-        RealEstateWealth = 50
-        RealEstatePledge = 51
-        TechEquipment = 52
-        Standing = 53
-        OfficeEquipment = 54
-        Transport_retraining = 55
-        BankDepositeAccounts = 56
+        Pledge = 42
+        TransportRetraining = 43
+        OfficeEquipmentRetraining = 44
+        TechEquipmentRetraining = 45
+        Livestock = 46
+        Vehicles = 47
+        Stocks = 48
+        StocksOther = 49
+        RealEstateIncome = 50
+        RealEstateWealth = 51
+        RealEstatePledge = 52
+        TechEquipment = 53
+        Standing = 54
+        OfficeEquipment = 55
+        Transport_retraining = 56
+        BankDepositeAccounts = 57
         ''' <summary>
         ''' The citizen's receivables (the personal group 0000001C) and the groups the data-mart exposure
         ''' sorts the estate by (026 ProcedureExposureSource); no system row stands for the latter in the schema.
         ''' </summary>
         <CodeAndDescription("Receivables", "Дебиторская задолженность"), EnumGuid("{0000001C-0000-0000-0000-000000000000}")>
-        Receivables = 57
+        Receivables = 58
         <CodeAndDescription("ConditionallyEstate", "Недвижимое имущество (условно-ликвидное)")>
-        ConditionallyEstate = 58
+        ConditionallyEstate = 59
         <CodeAndDescription("SubconditionallyEstate", "Недвижимое имущество (подгруппа условно-ликвидного)")>
-        SubconditionallyEstate = 59
+        SubconditionallyEstate = 60
         <CodeAndDescription("IlliquidEstate", "Недвижимое имущество (неликвидное)")>
-        IlliquidEstate = 60
+        IlliquidEstate = 61
         <CodeAndDescription("SubIlliquidEstate", "Недвижимое имущество (подгруппа неликвидного)")>
-        SubIlliquidEstate = 61
+        SubIlliquidEstate = 62
         <CodeAndDescription("Illiquid", "Неликвидные")>
-        Illiquid = 62
+        Illiquid = 63
         <CodeAndDescription("ConditionallyLiquid", "Условно-ликвидные")>
-        ConditionallyLiquid = 63
+        ConditionallyLiquid = 64
         <CodeAndDescription("ApprovedExpenses", "Утвержденные расходы")>
-        ApprovedExpenses = 64
+        ApprovedExpenses = 65
         <CodeAndDescription("ConditionalReceivables", "Условная дебиторская задолженность")>
-        ConditionalReceivables = 65
+        ConditionalReceivables = 66
         <CodeAndDescription("AdditionalDocumentation", "Дополнительная документация")>
-        AdditionalDocumentation = 66
+        AdditionalDocumentation = 67
         <CodeAndDescription("AdditionalMaterials", "Дополнительные материалы")>
-        AdditionalMaterials = 67
+        AdditionalMaterials = 68
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
