@@ -1875,3 +1875,6 @@ CREATE TABLE FilterStorage (
 ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_type integer;
 -- The date the program closed a procedure (032's deleted-procedures list beside gartaro_procedure_switch_date)
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS gartaro_procedure_close_date timestamp;
+-- 038 valvinia binds: the manager's signature image is read and written as bytes (ManagerDS.sign_image,
+-- the rosa and soldebex binds, the reports' EManager)
+ALTER TABLE Manager ALTER COLUMN sign_image TYPE bytea USING sign_image::bytea;

@@ -897,7 +897,7 @@ Partial Public Class ManagerDS
                     ByVal russian_post_token As String,  _
                     ByVal sex As Boolean,  _
                     ByVal shortsro As String,  _
-                    ByVal sign_image As String,  _
+                    ByVal sign_image() As Byte,  _
                     ByVal snils As String,  _
                     ByVal sro_address As String,  _
                     ByVal sro_address_json As String,  _
@@ -1142,7 +1142,7 @@ Partial Public Class ManagerDS
             Me.Columns.Add(Me.columnsex)
             Me.columnshortsro = New System.Data.DataColumn("shortsro", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnshortsro)
-            Me.columnsign_image = New System.Data.DataColumn("sign_image", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnsign_image = New System.Data.DataColumn("sign_image", GetType(Byte()), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsign_image)
             Me.columnsnils = New System.Data.DataColumn("snils", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsnils)
@@ -2121,10 +2121,10 @@ Partial Public Class ManagerDS
             End Set
         End Property
         
-        Public Property sign_image() As String
+        Public Property sign_image() As Byte()
             Get
                 Try 
-                    Return CType(Me(Me.tableManager.sign_imageColumn),String)
+                    Return CType(Me(Me.tableManager.sign_imageColumn),Byte())
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -19,7 +19,7 @@ namespace valvinia.mod.bind_ama
     /// Пишет в папку источника отдельными файлами Файловое хранилище/&lt;Должник&gt;/&lt;Управляющий&gt;/&lt;&gt;/.../...
     /// &lt;относительный_путь&gt; – путь котрый уже есть в файловом хранилище относительно папки Файловое хранилище/&lt;Должник&gt;/&lt;Управляющий&gt;/&lt;&gt;/&lt;&gt;/
     /// </summary>
-    public class ProcedureStorageWriter : valvinia.mod.IГенератор_документов
+    public class ProcedureStorageWriter : valvinia.mod.bind_gartaro.IГенератор_документов
     {
         /// <summary>
         /// Logger shared by all instances; save failures are written here before the exception is

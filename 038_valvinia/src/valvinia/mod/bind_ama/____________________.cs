@@ -19,7 +19,7 @@ namespace valvinia.mod.bind_ama
     /// Older writer. Every save gets "_{ticks}" appended to the name. Text is stored as .doc
     /// whatever its source extension.
     /// </summary>
-    public class Генератор_документов : valvinia.mod.IГенератор_документов
+    public class Генератор_документов : valvinia.mod.bind_gartaro.IГенератор_документов
     {
         public Генератор_документов()
         {

@@ -342,7 +342,7 @@ namespace GARTARO.Data.CS.AttachedFile
         {
             // The folder under the root comes from a lookup by procedure id; the record's files go
             // in <root>\<that folder>\<middlePath>\<itemId>.
-            return Path.Combine(Settings.Instance.AConnectedFMRoot, OBVEVO.Data.BO.FileStorageBO.GetFolderByManProcId(manprocId), middlePath, itemId.ToString());
+            return Path.Combine(OBVEVO.Common.Settings.Instance.AConnectedFMRoot, OBVEVO.Data.BO.FileStorageBO.GetFolderByManProcId(manprocId), middlePath, itemId.ToString());
         }
 
         public static string GetCurrentFilesPath(Guid manprocId, Guid itemId, OBVEVO.Data.DBCommon.AccountingTypeEnum accountingType)
@@ -383,7 +383,7 @@ namespace GARTARO.Data.CS.AttachedFile
 
         public static string GetCurrentFilesPath(Guid manprocId, string middlePath)
         {
-            return Path.Combine(Settings.Instance.AConnectedFMRoot, OBVEVO.Data.BO.FileStorageBO.GetFolderByManProcId(manprocId), middlePath);
+            return Path.Combine(OBVEVO.Common.Settings.Instance.AConnectedFMRoot, OBVEVO.Data.BO.FileStorageBO.GetFolderByManProcId(manprocId), middlePath);
         }
 
         public static string GetCurrentFilesPath(Guid manprocId, OBVEVO.Data.BO.AssemblyType type)
@@ -392,9 +392,9 @@ namespace GARTARO.Data.CS.AttachedFile
             {
                 case OBVEVO.Data.BO.AssemblyType.Committee:
                     return GetCurrentFilesPath(manprocId, AttachedFilePath.CommitteeMeeting);
-                case OBVEVO.Data.BO.AssemblyType.Worker:
+                case OBVEVO.Data.BO.AssemblyType.Workers:
                     return GetCurrentFilesPath(manprocId, AttachedFilePath.WorkerMeeting);
-                case OBVEVO.Data.BO.AssemblyType.Developer:
+                case OBVEVO.Data.BO.AssemblyType.Builders:
                     return GetCurrentFilesPath(manprocId, AttachedFilePath.DeveloperMeeting);
             }
 
@@ -406,7 +406,7 @@ namespace GARTARO.Data.CS.AttachedFile
         public static string GetCurrentFilesPath(Guid manprocId, bool isApproved = false)
         {
             var middlePath = isApproved ? AttachedFilePath.ApprovedReport : AttachedFilePath.Report;
-            return Path.Combine(Settings.Instance.AConnectedFMRoot, OBVEVO.Data.BO.FileStorageBO.GetFolderByManProcId(manprocId), middlePath);
+            return Path.Combine(OBVEVO.Common.Settings.Instance.AConnectedFMRoot, OBVEVO.Data.BO.FileStorageBO.GetFolderByManProcId(manprocId), middlePath);
         }
     }
 

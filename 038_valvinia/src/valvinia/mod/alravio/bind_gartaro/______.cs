@@ -10,7 +10,6 @@ using GARTARO.ActionLog.Controllers;
 using GARTARO.Data.CS.AttachedFile;
 using GARTARO.Data.CS.FileStorage.BO;
 using GARTARO.DBHelpers;
-using gartaro_tests.retp_common_tests;
 using Newtonsoft.Json.Linq;
 using OBVEVO.Reports.BO;
 using valvinia.mod.alravio.lot;

@@ -1,17 +1,10 @@
 using GARTARO.Data.CS;
 using GARTARO.Data.CS.CustomMessageBox;
 using GARTARO.Data.CS.Managers.ELKProps.Controller;
-using GARTARO.Data.CS.PaymentOrderFromCourt;
 using GARTARO.Domain;
 using GARTARO.FileStore.Core.Controllers;
 using GARTARO.FileStore.Core.Interfaces;
 using GARTARO.FileStore.Forms;
-using valvinia.mod.bind_ama.api;
-using valvinia.mod.obledor.api;
-using valvinia.mod.obledor.seed;
-using valvinia.mod.rsem.seed;
-using valvinia.mod.seed;
-using valvinia.mod.seed2;
 using qualavik.obledor.seed;
 using Interop.Datamart;
 using Interop.Instruction;
@@ -38,7 +31,7 @@ namespace valvinia.mod.obledor.bind_ama
     /// application. Three per-instance caches keep resolved paths so repeated checks do not reload
     /// documents from storage.
     /// </summary>
-    public class Методы : Tested_over_ama_db
+    public class Методы : valvinia.mod.obledor.bind_gartaro.Tested_over_gartaro_db
     {
         private readonly ILog _log;
         private const string SKB_APPLICATION_FOLDER_NAME = "Заявки на открытие спецсчетов";

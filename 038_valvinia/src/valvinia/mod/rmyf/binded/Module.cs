@@ -1,7 +1,4 @@
 using valvinia.mod.rmyf.bind_ama;
-using valvinia.mod.rmyf.seed;
-using valvinia.mod.seed;
-using valvinia.mod.seed2;
 using log4net;
 using System;
 using System.Windows.Forms;
