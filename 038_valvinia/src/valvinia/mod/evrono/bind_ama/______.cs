@@ -1,6 +1,5 @@
 using valvinia.db;
 using valvinia.mod.evrono.Models;
-using valvinia.mod.evrono.Web;
 using GARTARO.Data.CS.MajorBank.BO;
 using Interop.Datamart;
 using log4net;
@@ -18,7 +17,7 @@ using System.Windows.Forms;
 
 namespace valvinia.mod.evrono.bind_ama
 {
-    public class Методы : Tested_over_ama
+    public class Методы : valvinia.mod.evrono.Tested_over_gartaro
     {
         protected Form m_owner;
 
@@ -435,10 +434,10 @@ namespace valvinia.mod.evrono.bind_ama
             switch (markName)
             {
                 case "CLICK_SIGN_AND_SEND":
-                    section = DMStatisticSections.EVRONO_CLICK_SIGN_AND_SEND;
+                    section = DMStatisticSections.SignAndSendEVRONO;
                     break;
                 case "SIGN_BY_DSM_UTIL":
-                    section = DMStatisticSections.EVRONO_SIGN_BY_DSM_UTIL;
+                    section = DMStatisticSections.SignByDigitalSignatureManagerFromEVRONO;
                     break;
                 default:
                     log.ErrorFormat("Неизвестная метка для отправки статистики на витрину данных {0}", markName);

@@ -46,6 +46,17 @@ namespace valvinia.mod.obledor.bind_ama
         // кэш путей к ПДН для отчета в СКБ для АУ
         private IDictionary<Guid, string> _managerPDNPathCache;
 
+        public Методы(valvinia.db.IConnection connection, IModuleRosaBridge bridge, Guid currentManProcId, bool isProEdition, IWin32Window owner = null)
+            : base(connection, currentManProcId, isProEdition, owner?.Handle)
+        {
+            _log = LogManager.GetLogger(typeof(Методы));
+            _bridge = bridge;
+            _owner = owner;
+            _procedurePathCache = new Dictionary<Guid, string>();
+            _managerPassportPathCache = new Dictionary<Guid, string>();
+            _managerPDNPathCache = new Dictionary<Guid, string>();
+        }
+
         /// <summary>
         /// Returns the path of the manager's passport scan, or null if the user cancels. An
         /// existing file is offered first, and the chosen path is always written to the passport
@@ -411,13 +422,13 @@ namespace valvinia.mod.obledor.bind_ama
             switch (mark)
             {
                 case МеткиСтатистики.СчетСогласован:
-                    DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.ManagerAppRMAgreed);
+                    DMStatisticSender.Instance.SendStatistic("", "", "", Interop.Datamart.DMStatisticSections.ManagerAppRMAgreed);
                     break;
                 case МеткиСтатистики.СчетПополнен:
-                    DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.ManagerAppRSFilled);
+                    DMStatisticSender.Instance.SendStatistic("", "", "", Interop.Datamart.DMStatisticSections.ManagerAppRSFilled);
                     break;
                 case МеткиСтатистики.СчетОткрыт:
-                    DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.ManagerAppRMRSOpened);
+                    DMStatisticSender.Instance.SendStatistic("", "", "", Interop.Datamart.DMStatisticSections.ManagerAppRMRSOpened);
                     break;
             }
         }

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 
 namespace valvinia.mod.rmyf.bind_ama
 {
-    public class Методы : valvinia.mod.rmyf.bind_ama.Tested_over_ama_db
+    public class Методы : valvinia.mod.rmyf.bind_gartaro.Tested_over_gartaro_db
     {
         private GARTARO.Data.CS.ImportBankStatement.Model.IBankStatementBridge m_bs_bridge;
 
