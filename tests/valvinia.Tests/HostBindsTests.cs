@@ -101,5 +101,81 @@ namespace valvinia.Tests
             var resk = new host::valvinia.mod.welrinix.Module(m_db.ConnectionString, null, null, new valvinia.mod.welrinix.binded.FunctionMarker(new Sender { Sent = m_sent }));
             Assert.ThrowsAny<Exception>(() => resk.browser_external_ajax("GET", "man-debtor-ui.php?action=manager.info&inn=000000000000", null));
         }
+
+        sealed class Page : GARTARO.MonitoringProcedures.Seed.IWebScriptExecutor
+        {
+            public readonly System.Collections.Concurrent.BlockingCollection<string> Scripts = new System.Collections.Concurrent.BlockingCollection<string>();
+            public void ExecuteVoidScriptAsync(string javascript) => Scripts.Add(javascript);
+            public System.Threading.Tasks.Task<string> ExecuteScriptAsync(string javascript) { Scripts.Add(javascript); return System.Threading.Tasks.Task.FromResult(""); }
+            public string Next() { Assert.True(Scripts.TryTake(out var s, 60000)); return s; }
+        }
+
+        sealed class TabSettings : GARTARO.MonitoringProcedures.Seed.IMonitoringProceduresSettings
+        {
+            public Guid? FilterByManagerId { get; set; }
+            public Guid? FilterByProcedureTypeId { get; set; }
+            public GARTARO.MonitoringProcedures.Seed.ProceduresCloseTypes LoadProceduresByClosed { get; set; }
+            public GARTARO.MonitoringProcedures.Seed.GartaroEditions GartaroEdition { get; set; }
+        }
+
+        sealed class RetpBridge : GARTARO.MonitoringProcedures.RETP.IRetpManUiBridge
+        {
+            public Guid GetCurrentUserId() => Guid.Empty;
+            public bool IsEnterprise() => false;
+            public string GetToken() => "";
+            public string GetProductVersion() => "";
+            public string GetProductEdition() => "";
+            public void PostEfrsbTradeDraft(Guid managerId, Guid procedureId, Guid debtorId, string publicationJson, System.Windows.Forms.IWin32Window owner) => throw new NotSupportedException();
+        }
+
+        [Fact]
+        public void Bidding_tab_answers_the_page_with_the_manager_from_the_program_database()
+        {
+            var tab = new GARTARO.MonitoringProcedures.RETP.RetpManUiTabExternal("", "770000000001", "", new RetpBridge(), new Npgsql.NpgsqlConnection(m_db.ConnectionString));
+            var page = new Page();
+            tab.OnTabInit(page, null, new TabSettings());
+
+            tab.ajax("k1", "GET", "ama-retp?action=manager.info&inn=770000000001", null, "cb");
+            var script = page.Next();
+            Assert.Contains("cb'](200, ", script);
+            Assert.Contains("3a000000-0000-0000-0000-000000000001", script);
+            Assert.Contains("112-233-445 95", script);
+
+            tab.ajax("k2", "GET", "ama-retp?action=manager.info&inn=000000000000", null, "cb");
+            Assert.Contains("cb'](400, ", page.Next());
+        }
+
+        sealed class KommersantHost : GARTARO.MonitoringProcedures.KommersantMessages.IKommersantMessagesBridge, GARTARO.MonitoringProcedures.RSKS.IKommersPubBridge, GARTARO.Documents.Core.IKommersantMessageProvider
+        {
+            public void ShowAlert(string message, System.Windows.Forms.IWin32Window owner) => throw new NotSupportedException();
+            public bool ShowDialog(string message, System.Windows.Forms.IWin32Window owner) => throw new NotSupportedException();
+            public GARTARO.MonitoringProcedures.KommersantMessages.Models.ApplicationKommersantModel GetApplicationInfo(Guid manProcId) => throw new NotSupportedException();
+            public string GetProcedurePath(Guid manProcId) => throw new NotSupportedException();
+            public string GetRootPath() => throw new NotSupportedException();
+            public string OpenFolderDialog(string folderName, System.Windows.Forms.IWin32Window owner) => throw new NotSupportedException();
+            public bool SaveDocuments(Dictionary<string, string> fileDocNameContentDictionary, GARTARO.MonitoringProcedures.KommersantMessages.Models.ApplicationGenerationSettings generationSettings, List<GARTARO.MonitoringProcedures.KommersantMessages.Models.ApplicationGenerationModel> documentList) => throw new NotSupportedException();
+            public void CreateNewMailOut(OBVEVO.Domain.Mails.MailOutInfo newMailOut) => throw new NotSupportedException();
+            public bool IsManagerHasSign(Guid manProcId) => false;
+            public void SendStatisticToDatamart(int statisticSectionNumber) { }
+            public Guid GetCurrentUserId() => Guid.Empty;
+            public bool IsEnterprise() => false;
+            public string GetToken() => "";
+            public string FormulateDefaultMessage(Guid manProcId, Guid procedureTypeId) => "";
+        }
+
+        [Fact]
+        public void Publisher_tab_lists_the_procedures_the_monitoring_filter_lets_through()
+        {
+            var host = new KommersantHost();
+            var tab = new GARTARO.MonitoringProcedures.RSKS.KommersPubTabExternal("", "770000000001", "", host, host, host, new Npgsql.NpgsqlConnection(m_db.ConnectionString));
+            var page = new Page();
+            tab.OnTabInit(page, null, new TabSettings { LoadProceduresByClosed = GARTARO.MonitoringProcedures.Seed.ProceduresCloseTypes.OnlyClosed });
+
+            tab.ajax("k1", "GET", "ui.php?action=ama.procedure.select2&q=ИВАН", null, "cb");
+            var script = page.Next();
+            Assert.StartsWith("cb(200, ", script);
+            Assert.Contains("a0000000-0000-0000-0000-000000000002", script);
+            Assert.DoesNotContain("a0000000-0000-0000-0000-000000000001", script);
+        }
     }
 }
