@@ -37,10 +37,10 @@ namespace valvinia.Tests
                 insert into ProcedureList (procedure_id, name, shortname) values
                   ('7a000000-0000-0000-0000-000000000001', 'Реализация имущества гражданина', 'РИ');
                 insert into Manager (manager_id, inn, lastname, firstname, middlename, snils, email, phone, elrolor_regnum,
-                                     shortsro, memberof, sro_inn, reception_time_begin, reception_time_end, c_address)
+                                     shortsro, memberof, sro_inn, reception_time_begin, reception_time_end, c_address, sign_image)
                 values ('3a000000-0000-0000-0000-000000000001', '770000000001', 'Петров', 'Пётр', 'Петрович', '112-233-445 95',
                         'au@mail.test', '+7 900 000-00-00', '12345', 'СРО АУ', 'Союз арбитражных управляющих', '7700000000',
-                        '2024-01-01 09:00', '2024-01-01 17:30', 'г Москва, ул Арбат, д 1');
+                        '2024-01-01 09:00', '2024-01-01 17:30', 'г Москва, ул Арбат, д 1', '\x89504e47');
                 insert into Deptor (deptor_id, name, inn) values
                   ('de000000-0000-0000-0000-000000000001', 'Иванов Иван Иванович', '500100732259'),
                   ('de000000-0000-0000-0000-000000000002', 'Иванова Мария Петровна', '500100732260'),
@@ -89,7 +89,7 @@ namespace valvinia.Tests
             Assert.Equal("09:00", manager.ExtraParams.ReceptionHours.Start);
             Assert.Equal("17:30", manager.ExtraParams.ReceptionHours.End);
             Assert.Equal("Союз арбитражных управляющих", manager.ExtraParams.SRO.FullName);
-            Assert.Equal("", manager.ExtraParams.Facsimile);
+            Assert.Equal("iVBORw==", manager.ExtraParams.Facsimile);
 
             resk.browser_external_ajax("GET", "man-debtor-ui.php?action=signing.certs&ignore_validation=true", null);
             Assert.Equal(new[] { DMStatisticSections.ReskСertificatesList }, m_sent.ToArray());

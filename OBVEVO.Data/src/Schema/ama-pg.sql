@@ -606,7 +606,7 @@ CREATE TABLE Manager (
     russian_post_token text,
     sex boolean,
     shortsro text,
-    sign_image text,
+    sign_image bytea,
     snils text,
     sro_address text,
     sro_address_json text,
@@ -1875,6 +1875,3 @@ CREATE TABLE FilterStorage (
 ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_type integer;
 -- The date the program closed a procedure (032's deleted-procedures list beside gartaro_procedure_switch_date)
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS gartaro_procedure_close_date timestamp;
--- 038 valvinia binds: the manager's signature image is read and written as bytes (ManagerDS.sign_image,
--- the rosa and soldebex binds, the reports' EManager)
-ALTER TABLE Manager ALTER COLUMN sign_image TYPE bytea USING sign_image::bytea;
