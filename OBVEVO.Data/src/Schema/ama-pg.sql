@@ -606,7 +606,7 @@ CREATE TABLE Manager (
     russian_post_token text,
     sex boolean,
     shortsro text,
-    sign_image text,
+    sign_image bytea,
     snils text,
     sro_address text,
     sro_address_json text,

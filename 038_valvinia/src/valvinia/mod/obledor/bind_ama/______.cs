@@ -1,17 +1,10 @@
 using GARTARO.Data.CS;
 using GARTARO.Data.CS.CustomMessageBox;
 using GARTARO.Data.CS.Managers.ELKProps.Controller;
-using GARTARO.Data.CS.PaymentOrderFromCourt;
 using GARTARO.Domain;
 using GARTARO.FileStore.Core.Controllers;
 using GARTARO.FileStore.Core.Interfaces;
 using GARTARO.FileStore.Forms;
-using valvinia.mod.bind_ama.api;
-using valvinia.mod.obledor.api;
-using valvinia.mod.obledor.seed;
-using valvinia.mod.rsem.seed;
-using valvinia.mod.seed;
-using valvinia.mod.seed2;
 using qualavik.obledor.seed;
 using Interop.Datamart;
 using Interop.Instruction;
@@ -38,7 +31,7 @@ namespace valvinia.mod.obledor.bind_ama
     /// application. Three per-instance caches keep resolved paths so repeated checks do not reload
     /// documents from storage.
     /// </summary>
-    public class Методы : Tested_over_ama_db
+    public class Методы : valvinia.mod.obledor.bind_gartaro.Tested_over_gartaro_db
     {
         private readonly ILog _log;
         private const string SKB_APPLICATION_FOLDER_NAME = "Заявки на открытие спецсчетов";
@@ -52,6 +45,17 @@ namespace valvinia.mod.obledor.bind_ama
         private IDictionary<Guid, string> _managerPassportPathCache;
         // кэш путей к ПДН для отчета в СКБ для АУ
         private IDictionary<Guid, string> _managerPDNPathCache;
+
+        public Методы(valvinia.db.IConnection connection, IModuleRosaBridge bridge, Guid currentManProcId, bool isProEdition, IWin32Window owner = null)
+            : base(connection, currentManProcId, isProEdition, owner?.Handle)
+        {
+            _log = LogManager.GetLogger(typeof(Методы));
+            _bridge = bridge;
+            _owner = owner;
+            _procedurePathCache = new Dictionary<Guid, string>();
+            _managerPassportPathCache = new Dictionary<Guid, string>();
+            _managerPDNPathCache = new Dictionary<Guid, string>();
+        }
 
         /// <summary>
         /// Returns the path of the manager's passport scan, or null if the user cancels. An
@@ -418,13 +422,13 @@ namespace valvinia.mod.obledor.bind_ama
             switch (mark)
             {
                 case МеткиСтатистики.СчетСогласован:
-                    DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.ManagerAppRMAgreed);
+                    DMStatisticSender.Instance.SendStatistic("", "", "", Interop.Datamart.DMStatisticSections.ManagerAppRMAgreed);
                     break;
                 case МеткиСтатистики.СчетПополнен:
-                    DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.ManagerAppRSFilled);
+                    DMStatisticSender.Instance.SendStatistic("", "", "", Interop.Datamart.DMStatisticSections.ManagerAppRSFilled);
                     break;
                 case МеткиСтатистики.СчетОткрыт:
-                    DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.ManagerAppRMRSOpened);
+                    DMStatisticSender.Instance.SendStatistic("", "", "", Interop.Datamart.DMStatisticSections.ManagerAppRMRSOpened);
                     break;
             }
         }
