@@ -7,7 +7,6 @@ using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Interop;
 using OBVEVO.Analytics;
-using OBVEVO.Data.BO.Debtor;
 
 namespace GARTARO.Data.CS.EFRSB
 {

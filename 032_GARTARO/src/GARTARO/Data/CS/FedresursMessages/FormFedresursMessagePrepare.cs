@@ -9,7 +9,6 @@ using System.Runtime.InteropServices;
 using System.Text;
 using System.Windows;
 using System.Windows.Forms;
-using GARTARO.Data.CS.FedresursMessages.Controllers;
 using GARTARO.Data.CS.FedresursMessages.Interfaces;
 using GARTARO.Data.CS.FedresursMessages.Model;
 using GARTARO.Domain;

@@ -4,7 +4,6 @@ using OBVEVO.Common;
 using OBVEVO.Common.CS;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.DBHelpers;
 using OBVEVO.Interop;
 using OBVEVO.UIBase;
 using GARTARO.Domain.DebtorDebt;
@@ -161,7 +160,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 		}
 		public void btnFindToEFRSB_Click(object sender, EventArgs e)
 		{
-			WinAPIWrapper.ShellExecute(OBVEVO.Common.Settings.Instance.FedresursLink + "/DebtorsSearch.aspx");
+			OBVEVO.Common.CS.WinAPIWrapper.ShellExecute(OBVEVO.Common.Settings.Instance.FedresursLink + "/DebtorsSearch.aspx");
 		}
 		public void txtCaseNumber_TextChanged(object sender, EventArgs e)
 		{
