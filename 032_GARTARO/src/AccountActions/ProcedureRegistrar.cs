@@ -10,7 +10,7 @@ using GARTARO.Data.CS.FileStorage.BO;
 
 using System.Linq;
 using System.IO;
-using GARTARO.Data.CS.ProcedureRegister.Dataset;
+using OBVEVO.Data;
 using System.Collections.Generic;
 using App.Contacts;
 using App.DataExchange;

@@ -5,7 +5,7 @@ using OBVEVO.SharpUtils.Actions;
 using OBVEVO.Domain.Procedures;
 using GARTARO.Domain;
 using Newtonsoft.Json;
-using GARTARO.Data.CS.ProcedureRegister.Dataset;
+using OBVEVO.Data;
 using Npgsql;
 using GARTARO.Data.CS.ProcedureRegister.DAO;
 using GARTARO.Data.CS;

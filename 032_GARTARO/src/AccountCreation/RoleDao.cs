@@ -5,7 +5,7 @@ using System.Data;
 using log4net;
 
 using GARTARO.Data.CS;
-using GARTARO.Data.CS.UserPermission.DAO.Datasets;
+using OBVEVO.Data;
 using GARTARO.Domain;
 using DataAccess;
 

@@ -1,4 +1,4 @@
-using GARTARO.Data.CS.ImportBankStatement.DataSet;
+using OBVEVO.Data;
 using GARTARO.Data.CS.ImportBankStatement.Forms.CurClaimProps;
 using GARTARO.Data.CS.ImportBankStatement.Model;
 using App.Contacts;

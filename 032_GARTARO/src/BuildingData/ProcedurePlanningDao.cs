@@ -6,7 +6,7 @@ using OBVEVO.SharpUtils.Actions;
 using OBVEVO.Domain.Procedures;
 using GARTARO.Domain;
 using Newtonsoft.Json;
-using GARTARO.Data.CS.ProcedureRegister.Dataset;
+using OBVEVO.Data;
 using GARTARO.Data.CS.ProcedureRegister.DAO;
 using GARTARO.Data.CS;
 using System.Runtime;

@@ -7,7 +7,7 @@ using System.Text;
 using log4net;
 
 using GARTARO.Data.CS;
-using GARTARO.Data.CS.UserPermission.DAO.Datasets;
+using OBVEVO.Data;
 using GARTARO.Domain;
 
 namespace DataAccess

@@ -4,7 +4,7 @@ using System.Data;
 using System.Text;
 using GARTARO.Data.CS;
 using GARTARO.Domain;
-using GARTARO.Data.CS.UserPermission.DAO.Datasets;
+using OBVEVO.Data;
 using DataAccess;
 using log4net;
 

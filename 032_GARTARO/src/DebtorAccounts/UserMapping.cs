@@ -1,5 +1,5 @@
 using System.Text;
-using GARTARO.Data.CS.UserPermission.DAO.Datasets;
+using OBVEVO.Data;
 using GARTARO.Domain;
 
 namespace DebtorAccounts

@@ -1,5 +1,5 @@
 using GARTARO.Data.CS;
-using GARTARO.Data.CS.CourtContact.Dataset;
+using OBVEVO.Data;
 using GARTARO.Data.CS.CourtContact.Model;
 using App.DataExchange;
 using System;

@@ -1,6 +1,6 @@
 using System;
 using GARTARO.Data.CS;
-using GARTARO.Data.CS.BuildingDeveloper.Dataset;
+using OBVEVO.Data;
 using System.Data;
 using System.Text;
 

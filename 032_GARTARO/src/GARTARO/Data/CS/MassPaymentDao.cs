@@ -4,7 +4,7 @@ using System.Data;
 using System.Linq;
 using System.Text;
 using GARTARO.Domain;
-using GARTARO.Data.CS.MassPayment.Dataset;
+using OBVEVO.Data;
 using GARTARO.Data.CS.MassPayment.Model;
 using OBVEVO.Domain.MassPayment;
 using OBVEVO.Domain.Bank;

@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using GARTARO.Data.CS.BuildingDeveloper.Dataset;
+using OBVEVO.Data;
 using GARTARO.Data.CS.BuildingDeveloper.Model;
 using GARTARO.Data.CS.BuildingDeveloper.Mapping;
 using System.Data;

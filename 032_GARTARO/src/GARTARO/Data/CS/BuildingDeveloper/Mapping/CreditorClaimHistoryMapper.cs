@@ -1,4 +1,4 @@
-using GARTARO.Data.CS.BuildingDeveloper.Dataset;
+using OBVEVO.Data;
 using GARTARO.Data.CS.BuildingDeveloper.Model;
 using System;
 

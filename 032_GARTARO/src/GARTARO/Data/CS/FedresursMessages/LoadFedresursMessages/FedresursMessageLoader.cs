@@ -1,5 +1,5 @@
 using GARTARO.AutomationEFRSB.Controllers;
-using GARTARO.Data.CS.FedresursMessages.LoadFedresursMessages.DataSet;
+using OBVEVO.Data;
 using App.Reporting.Meetings;
 using c = Interop.Mimelio.efrsb;
 using log4net;

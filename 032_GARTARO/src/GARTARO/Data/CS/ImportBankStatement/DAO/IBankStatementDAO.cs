@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using GARTARO.Data.CS.ImportBankStatement.DataSet;
+using OBVEVO.Data;
 
 namespace GARTARO.Data.CS.ImportBankStatement.DAO
 {

@@ -1,5 +1,4 @@
 using GARTARO.Data.CS.ItemListCreditorClaim.DAO;
-using GARTARO.Data.CS.ItemListCreditorClaim.Dataset;
 using GARTARO.Data.CS.ItemListCreditorClaim.Models;
 using log4net;
 using Npgsql;

@@ -5,7 +5,7 @@ using System.Data.Common;
 using System.Linq;
 using log4net;
 using gartaro.valvinia.rbnk;
-using GARTARO.Data.CS.MajorBank.Dataset;
+using OBVEVO.Data;
 using GARTARO.Data.CS.MajorBank.Model;
 using OBVEVO.Common;
 

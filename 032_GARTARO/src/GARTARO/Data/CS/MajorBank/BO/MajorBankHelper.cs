@@ -1,5 +1,4 @@
 using System.Linq;
-using GARTARO.Data.CS.MajorBank.Dataset;
 using GARTARO.Data.CS.MajorBank.Model;
 using gartaro.valvinia.rbnk;
 using OBVEVO.Common;
