@@ -127,7 +127,7 @@ namespace AccountActions
       row.inreport = true;
       row.is_main = true;
       row.account_name = "Основной";
-      row.account_group = Convert.ToInt32(GARTARO.Domain.AccountingGroupsEnum.Usual);
+      row.account_group = Convert.ToInt32(GARTARO.Domain.AccountingGroupsEnum.DebtorsFounds);
       row.is_show_in_accounting_summary = true;
 
       dataset.Account.AddAccountRow(row);
@@ -141,7 +141,7 @@ namespace AccountActions
       row.inreport = true;
       row.is_main = false;
       row.account_name = "Касса";
-      row.account_group = Convert.ToInt32(GARTARO.Domain.AccountingGroupsEnum.Cash);
+      row.account_group = Convert.ToInt32(GARTARO.Domain.AccountingGroupsEnum.Cashbox);
       row.is_show_in_accounting_summary = true;
 
       dataset.Account.AddAccountRow(row);
@@ -156,7 +156,7 @@ namespace AccountActions
       row.inreport = false;
       row.is_main = false;
       row.account_name = "Собственные средства АУ";
-      row.account_group = Convert.ToInt32(GARTARO.Domain.AccountingGroupsEnum.OwnFunds);
+      row.account_group = Convert.ToInt32(GARTARO.Domain.AccountingGroupsEnum.OwnFoundsAU);
       row.is_show_in_accounting_summary = true;
 
       dataset.Account.AddAccountRow(row);
@@ -170,7 +170,7 @@ namespace AccountActions
       row.inreport = true;
       row.is_main = false;
       row.account_name = "Задатки";
-      row.account_group = Convert.ToInt32(GARTARO.Domain.AccountingGroupsEnum.Deposits);
+      row.account_group = Convert.ToInt32(GARTARO.Domain.AccountingGroupsEnum.Makings);
       row.is_show_in_accounting_summary = true;
 
       dataset.Account.AddAccountRow(row);
@@ -184,7 +184,7 @@ namespace AccountActions
       row.inreport = true;
       row.is_main = false;
       row.account_name = "Залоговый";
-      row.account_group = Convert.ToInt32(GARTARO.Domain.AccountingGroupsEnum.PawnLoan);
+      row.account_group = Convert.ToInt32(GARTARO.Domain.AccountingGroupsEnum.Mortgage);
       row.is_show_in_accounting_summary = true;
 
       dataset.Account.AddAccountRow(row);
@@ -319,7 +319,7 @@ namespace AccountActions
       int debtNum = 0;//номер долга
       string courtCategory = contactDao.GetFeeDescription(procedureInfo.ProcedureType);
 
-      CreditorClaimDS dataset = new CreditorClaimDS();
+      CreditorRegistryDS dataset = new CreditorRegistryDS();
       var dateList = GetDateRange(beginDate, finishDate);
 
 

@@ -107,7 +107,7 @@ namespace AccountCreation
                     foreach (AccountDS.AccountRow row in ds.Account)
                     {
                         // Each account group gets exactly one opening operation, with amount 0.
-                        AccountTransactionDS transactionDs = CreateInitialZeroTransaction(row.account_id);
+                        AccountDS transactionDs = CreateInitialZeroTransaction(row.account_id);
                         InsertAccountTransactions(transactionDs, transaction);
                     }
                 }
@@ -125,12 +125,12 @@ namespace AccountCreation
         /// </summary>
         /// <param name="accountId">Идентификатор учетной группы.</param>
         /// <returns>DataSet с данными для создания начального нуля.</returns>
-        private AccountTransactionDS CreateInitialZeroTransaction(Guid accountId)
+        private AccountDS CreateInitialZeroTransaction(Guid accountId)
         {
             // Builds a one-row DataSet in the Added state, so InsertAccountTransactions writes
             // exactly one operation.
-            AccountTransactionDS ds = new AccountTransactionDS();
-            AccountTransactionDS.AccountTransactionRow row = null;
+            AccountDS ds = new AccountDS();
+            AccountDS.AccountTransactionRow row = null;
 
             // Создаем строку
             row = ds.AccountTransaction.NewAccountTransactionRow();
@@ -159,7 +159,7 @@ namespace AccountCreation
         /// </summary>
         /// <param name="ds">Данные для записи в БД.</param>
         /// <param name="transaction">Транзакция, в рамках которой выполняется данный запрос</param>
-        private void InsertAccountTransactions(AccountTransactionDS ds, IDbTransaction transaction)
+        private void InsertAccountTransactions(AccountDS ds, IDbTransaction transaction)
         {
             // Column and parameter lists must match one to one; the values come from the row
             // columns named in the parameter mappings below.

@@ -3,13 +3,14 @@ using System.Data;
 using System.Text;
 
 using GARTARO.Data.CS;
+using Common = GARTARO.Data.CS.Common;
 using OBVEVO.Common;
 using OBVEVO.Domain.Procedures;
 using OBVEVO.SharpUtils.Actions;
 
 namespace AccountCreation
 {
-    using GARTARO.Data.CS.ProcedureRegister.Dataset;
+    using OBVEVO.Data;
 
     /// <summary>
     /// Класс для работы с таблицей "Messages"
@@ -45,7 +46,7 @@ namespace AccountCreation
         /// <exception cref="System..Exception">Произошла ошибка при создании сообщений</exception>
         public void RegisterProcedure(CourtProcedureInfo procedureInfo, Guid userId, IDbTransaction trans)
         {
-            MessageDS messagesDs = new MessageDS();
+            MessagesDS messagesDs = new MessagesDS();
 
             // The BKI reminder is the only message built here; the dataset may stay empty.
             CreateMessageForBKI(messagesDs, procedureInfo, userId);
@@ -61,7 +62,7 @@ namespace AccountCreation
         /// <param name="cds">Набор данных сообщений</param>
         /// <param name="procedureInfo">Сведения о процедуре</param>
         /// <param name="userId">Идентификатор пользователя</param>
-        private void CreateMessageForBKI(MessageDS cds, CourtProcedureInfo procedureInfo, Guid userId)
+        private void CreateMessageForBKI(MessagesDS cds, CourtProcedureInfo procedureInfo, Guid userId)
         {
             // только для банкротства физических лиц
             if (!procedureInfo.Debtor.IsPhysical)
@@ -70,7 +71,7 @@ namespace AccountCreation
             }
 
             // тип объекта "процедура"
-            MessageDS.MessagesRow row = cds.Messages.NewMessagesRow();
+            MessagesDS.MessagesRow row = cds.Messages.NewMessagesRow();
             row.message_id = Guid.NewGuid();
             // Object type 9 marks the message as tied to a procedure; object_id then holds the
             // procedure id.
@@ -134,7 +135,7 @@ namespace AccountCreation
         /// <param name="cds">Набор данных</param>
         /// <param name="trans">Транзакция</param>
         /// <exception cref="System..Exception">Выбрасывает исключение, если произошла ошибка при вставке уведомлений</exception>
-        private void InsertMessages(MessageDS cds, IDbTransaction trans)
+        private void InsertMessages(MessagesDS cds, IDbTransaction trans)
         {
             // Column list, VALUES list and parameters must stay in matching order and count.
             StringBuilder sql = new StringBuilder();

@@ -8,7 +8,7 @@ using GARTARO.Data.CS.ProcedureRegister.DAO;
 
 namespace AccountCreation
 {
-    using GARTARO.Data.CS.ProcedureRegister.Dataset;
+    using OBVEVO.Data;
 
     /// <summary>
     /// Класс, представляющий доступ к данным по процедурам
@@ -85,11 +85,11 @@ namespace AccountCreation
         /// <param name="debtorId">Идентификатор должника</param>
         /// <param name="trans">Транзакция</param>
         /// <exception cref="System..Exception">Выбрасывает исключение, если возникла ошибка при получении сведений о должнике по идентификатору</exception>
-        public DebtorDS GetDebtorById(Guid debtorId, IDbTransaction trans)
+        public DeptorDS GetDebtorById(Guid debtorId, IDbTransaction trans)
         {
             try
             {
-                DebtorDS ds = new DebtorDS();
+                DeptorDS ds = new DeptorDS();
                 // заполним сведения о должнике
                 // заполнение FillDataSetByGuidID используется для типизированного набора данных
                 FillDataSetByGuidID("Deptor", "deptor_id", debtorId, ds, trans);

@@ -188,14 +188,14 @@ namespace AccountCreation
             if (_transactions == null)
             {
                 var documentContactInn = _operation.DocumentContactINN;
-                AccountTransactionDS accountTransactionDS =
+                AccountDS accountTransactionDS =
                     _importer.GetAccountTransactionsForInn(documentContactInn, _operation.Sum, _operation.PaymentDate.Date, _accountInfo.AccountId);
 
                 // Walks backwards because rows are removed inside the loop; a forward index would
                 // skip the row that moves into the removed slot.
                 for (var i = accountTransactionDS.AccountTransaction.Count - 1; i >= 0; i--)
                 {
-                    AccountTransactionDS.AccountTransactionRow accountTransactionRow =
+                    AccountDS.AccountTransactionRow accountTransactionRow =
                         accountTransactionDS.AccountTransaction[i];
 
                     if (_connectedOutcomeSums.ContainsKey(accountTransactionRow.transaction_id))
@@ -229,7 +229,7 @@ namespace AccountCreation
                 accountTransactionDS.AcceptChanges();
 
                 List<AccountTransaction> transactions = new List<AccountTransaction>();
-                foreach (AccountTransactionDS.AccountTransactionRow accountTransaction in accountTransactionDS.AccountTransaction)
+                foreach (AccountDS.AccountTransactionRow accountTransaction in accountTransactionDS.AccountTransaction)
                 {
                     AccountTransaction transaction = new AccountTransaction();
                     transaction.AccountTransactionId = accountTransaction.transaction_id;

@@ -143,7 +143,7 @@ namespace BankStatementImport
         /// <param name="debtorId">ID дела.</param>
         /// <param name="inn">ИНН контрагента.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS GetAccountTransactionsByInn(decimal sum, DateTime paymentDate, string numberAccount, Guid debtorId, string inn)
+        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetAccountTransactionsByInn(decimal sum, DateTime paymentDate, string numberAccount, Guid debtorId, string inn)
         {
             return this._dbQueryProvider.FindDuplicateTransactionsWithInn(sum, paymentDate, numberAccount, debtorId, inn);
         }
@@ -157,17 +157,17 @@ namespace BankStatementImport
         /// <param name="debtorId">ID дела.</param>
         /// <param name="contactDS">Контрагенты.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS GetAccountTransactionsForContacts(decimal sum, DateTime paymentDate, string numberAccount, Guid debtorId, GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contactDS)
+        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetAccountTransactionsForContacts(decimal sum, DateTime paymentDate, string numberAccount, Guid debtorId, GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contactDS)
         {
             // First tries a match on the INN of the first contact only. If that finds nothing, it
             // takes all transactions matching sum, date and account and keeps those whose payer
             // equals one of the contacts' name forms.
             if (contactDS.Contact.Count == 0)
             {
-                return new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS();
+                return new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
             }
 
-            GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS ds = this._dbQueryProvider.FindDuplicateTransactionsWithInn(sum, paymentDate, numberAccount, debtorId, contactDS.Contact[0].inn);
+            GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS ds = this._dbQueryProvider.FindDuplicateTransactionsWithInn(sum, paymentDate, numberAccount, debtorId, contactDS.Contact[0].inn);
 
             if (ds.AccountTransaction.Count > 0)
             {
@@ -181,7 +181,7 @@ namespace BankStatementImport
                 // Iterates backwards so that removing a row does not shift rows not yet visited.
                 for (int i = ds.AccountTransaction.Count - 1; i >= 0; i--)
                 {
-                    GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS.AccountTransactionRow accountTransactionRow = ds.AccountTransaction[i];
+                    GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS.AccountTransactionRow accountTransactionRow = ds.AccountTransaction[i];
                     // Case is ignored by lowering both sides. Otherwise the comparison is exact
                     // equality with one of the generated name forms.
                     string payerName = accountTransactionRow.payer.ToLower();
@@ -253,7 +253,7 @@ namespace BankStatementImport
         /// <param name="date">Дата фйла.</param>
         /// <param name="debtorId">ID дела.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS GetAccountTransactionsForInn(string inn, decimal sum, DateTime date, Guid debtorId)
+        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetAccountTransactionsForInn(string inn, decimal sum, DateTime date, Guid debtorId)
         {
             GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contactDS = this.GetContactsByInn(inn);
 
@@ -269,16 +269,16 @@ namespace BankStatementImport
         /// <param name="date">Дата фйла.</param>
         /// <param name="debtorId">ID дела.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS GetAccountTransactionsForContactSet(GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contactDS, decimal sum, DateTime date, Guid debtorId)
+        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetAccountTransactionsForContactSet(GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contactDS, decimal sum, DateTime date, Guid debtorId)
         {
             // Same two-step search as GetAccountTransactionsForContacts, against unconfirmed
             // outcomes with no account filter.
             if (contactDS.Contact.Count == 0)
             {
-                return new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS();
+                return new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
             }
 
-            GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS ds = this._dbQueryProvider.GetUnconfirmedOutcomesByInn(sum, date.Date, debtorId, contactDS.Contact[0].inn);
+            GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS ds = this._dbQueryProvider.GetUnconfirmedOutcomesByInn(sum, date.Date, debtorId, contactDS.Contact[0].inn);
 
             if (ds.AccountTransaction.Count > 0)
             {
@@ -291,7 +291,7 @@ namespace BankStatementImport
                 List<string> personalNamesList = this.GetPersonalNames(contactDS);
                 for (int i = ds.AccountTransaction.Count - 1; i >= 0; i--)
                 {
-                    GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS.AccountTransactionRow accountTransactionRow = ds.AccountTransaction[i];
+                    GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS.AccountTransactionRow accountTransactionRow = ds.AccountTransaction[i];
                     if (!personalNamesList.Contains(accountTransactionRow.payer.ToLower()))
                     {
                         ds.AccountTransaction.RemoveAccountTransactionRow(accountTransactionRow);

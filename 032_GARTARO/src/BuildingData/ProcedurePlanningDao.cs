@@ -9,6 +9,7 @@ using Newtonsoft.Json;
 using OBVEVO.Data;
 using GARTARO.Data.CS.ProcedureRegister.DAO;
 using GARTARO.Data.CS;
+using Common = GARTARO.Data.CS.Common;
 using System.Runtime;
 using OBVEVO.Common;
 

@@ -100,9 +100,9 @@ namespace DebtorAccounts
 		/// <param name="docnum">Номер документа.</param>
 		/// <param name="accountId">ID счёта учетной группы.</param>
 		/// <returns>БД с поступлениями/списаниями.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS FindDuplicateTransactions(decimal sum, System.DateTime date, string docnum, System.Guid accountId)
+		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS FindDuplicateTransactions(decimal sum, System.DateTime date, string docnum, System.Guid accountId)
 		{
-			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS();
+			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
 			System.Data.IDbDataAdapter adapter = GARTARO.Data.CS.Common.CreateDataAdapter(connection);
 			// The mapping must name the typed table, or Fill creates a separate "Table" and
 			// MakeAmountsPositive finds no rows.
@@ -151,9 +151,9 @@ namespace DebtorAccounts
 		/// <param name="accountId">ID счёта учетной группы.</param>
 		/// <param name="payerInn">ИНН.</param>
 		/// <returns>БД с поступлениями/списаниями.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS FindDuplicateTransactionsWithInn(decimal sum, System.DateTime date, string docnum, System.Guid accountId, string payerInn)
+		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS FindDuplicateTransactionsWithInn(decimal sum, System.DateTime date, string docnum, System.Guid accountId, string payerInn)
 		{
-			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS();
+			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
 			System.Data.IDbDataAdapter adapter = GARTARO.Data.CS.Common.CreateDataAdapter(connection);
 			adapter.TableMappings.Add("Table", "AccountTransaction");
 			try
@@ -188,7 +188,7 @@ namespace DebtorAccounts
 		/// <param name="date">Дата платежа.</param>
 		/// <param name="accountId">ID учётной группы.</param>
 		/// <returns>БД с поступлениями/списаниями.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS GetUnconfirmedOutcomes(decimal sum, System.DateTime date, System.Guid accountId)
+		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetUnconfirmedOutcomes(decimal sum, System.DateTime date, System.Guid accountId)
 		{
 			System.Text.StringBuilder queryBuilder = new System.Text.StringBuilder();
 			string selectPart = "SELECT T.* FROM AccountTransaction T ";
@@ -216,7 +216,7 @@ namespace DebtorAccounts
 			queryBuilder.Append(selectPart);
 			queryBuilder.Append(joinPart);
 			queryBuilder.Append(wherePart);
-			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS();
+			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
 			try
 			{
 				using (System.Data.IDbCommand command = connection.CreateCommand())
@@ -248,7 +248,7 @@ namespace DebtorAccounts
 		/// <param name="accountId">ID учётной группы.</param>
 		/// <param name="payerInn">ИНН.</param>
 		/// <returns>БД с поступлениями/списаниями.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS GetUnconfirmedOutcomesByInn(decimal sum, System.DateTime date, System.Guid accountId, string payerInn)
+		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetUnconfirmedOutcomesByInn(decimal sum, System.DateTime date, System.Guid accountId, string payerInn)
 		{
 			System.Text.StringBuilder queryBuilder = new System.Text.StringBuilder();
 			string selectPart = "SELECT T.* FROM AccountTransaction T ";
@@ -269,7 +269,7 @@ namespace DebtorAccounts
 			queryBuilder.Append(selectPart);
 			queryBuilder.Append(joinPart);
 			queryBuilder.Append(wherePart);
-			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS();
+			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
 			try
 			{
 				using (System.Data.IDbCommand command = connection.CreateCommand())
@@ -298,9 +298,9 @@ namespace DebtorAccounts
 		/// Сделать суммы в таблице положительными.
 		/// </summary>
 		/// <param name="transactions">БД с транзакциями.</param>
-		private void MakeAmountsPositive(GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS transactions)
+		private void MakeAmountsPositive(GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS transactions)
 		{
-			foreach (GARTARO.Data.CS.ImportBankStatement.DataSet.AccountTransactionDS.AccountTransactionRow row in transactions.AccountTransaction)
+			foreach (GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS.AccountTransactionRow row in transactions.AccountTransaction)
 			{
 				if (!row.IsamountNull())
 				{

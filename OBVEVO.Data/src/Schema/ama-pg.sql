@@ -1875,3 +1875,7 @@ CREATE TABLE FilterStorage (
 ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_type integer;
 -- The date the program closed a procedure (032's deleted-procedures list beside gartaro_procedure_switch_date)
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS gartaro_procedure_close_date timestamp;
+-- The reminder a procedure registration writes (032 MessageNotifier): its kind, due date and reference.
+ALTER TABLE Messages ADD COLUMN IF NOT EXISTS type smallint;
+ALTER TABLE Messages ADD COLUMN IF NOT EXISTS object_date timestamp;
+ALTER TABLE Messages ADD COLUMN IF NOT EXISTS reference_id text;

@@ -7,7 +7,7 @@ using GARTARO.Data.CS.ProcedureRegister.DAO;
 
 namespace App.Contacts
 {
-    using GARTARO.Data.CS.ProcedureRegister.Dataset;
+    using OBVEVO.Data;
 
     /// <summary>
     /// Класс, представляющий доступ к данным по контрагентам и кредиторам
@@ -307,7 +307,7 @@ namespace App.Contacts
         /// </summary>
         /// <param name="cCrDs">Набор данных</param>
         /// <param name="trans">Транзакция</param>
-        public void InsertCreditorClaim(CreditorClaimDS cCrDs, IDbTransaction trans)
+        public void InsertCreditorClaim(CreditorRegistryDS cCrDs, IDbTransaction trans)
         {
             // Column list, VALUES list and parameters must stay in matching order and count.
             StringBuilder sql = new StringBuilder();
@@ -394,9 +394,9 @@ namespace App.Contacts
         /// <param name="registryId">Идентификатор записи реестра</param>
         /// <param name="SrCoNum">Номер требования</param>
         /// <param name="Commitment">Наименование обязательства</param>
-        public void AddClaimRow(CreditorClaimDS CCRds, DateTime moveSortCore, DateTime endDate, decimal pos, Guid registryId, int SrCoNum, String Commitment)
+        public void AddClaimRow(CreditorRegistryDS CCRds, DateTime moveSortCore, DateTime endDate, decimal pos, Guid registryId, int SrCoNum, String Commitment)
         {
-            CreditorClaimDS.CreditorClaimRow CRcRws = null;
+            CreditorRegistryDS.CreditorClaimRow CRcRws = null;
             CRcRws = CCRds.CreditorClaim.NewCreditorClaimRow();
             // If the period starts and ends in the same month, the claim is dated on the start
             // date; otherwise on the last day of the end month. Example: start 10 Mar, end 15 Apr

@@ -1,7 +1,7 @@
 namespace App.DataExchange
 {
     using App.Contacts;
-    using GARTARO.Data.CS.ImportBankStatement.DataSet;
+    using OBVEVO.Data;
     using GARTARO.Data.CS.ImportBankStatement.Model;
     using GARTARO.Domain;
     using App.DebtorContacts;
@@ -335,11 +335,11 @@ namespace App.DataExchange
             }
             ContactDS ds = this.dataImporter.GetContactsByInn(documentContactINN);
 
-            AccountTransactionDS adsDouble;
+            AccountDS adsDouble;
             IList<ClaimInfo> list;
             ContactDS ct;
-            AccountTransactionDS adsDP;
-            AccountTransactionDS.AccountTransactionRow row;
+            AccountDS adsDP;
+            AccountDS.AccountTransactionRow row;
                 
 
             // Если контрагенты есть с таким ИНН
@@ -457,7 +457,7 @@ namespace App.DataExchange
                 {
                     progress("..найдены записи денежных операций с теми же данными.");
                 }
-                AccountTransactionDS.AccountTransactionRow transactionRow = adsDouble.AccountTransaction[0];
+                AccountDS.AccountTransactionRow transactionRow = adsDouble.AccountTransaction[0];
                 operation.Category = transactionRow.category;
                 operation.SubCategory = transactionRow.subcategory;
                 if (!transactionRow.Iscur_claim_idNull())
@@ -539,7 +539,7 @@ namespace App.DataExchange
                 {
                     progress("..найден неподтверждённый расход, для связи с текущей денежной операцией.");
                 }
-                AccountTransactionDS.AccountTransactionRow row2 = adsDouble.AccountTransaction[0];
+                AccountDS.AccountTransactionRow row2 = adsDouble.AccountTransaction[0];
                 operation.Category = row2.category;
                 operation.SubCategory = row2.subcategory;
                 operation.ConnectedOutcomeId = row2.transaction_id;

@@ -8,7 +8,7 @@ using System.Linq;
 namespace App.DataExchange
 {
     /// <summary>
-    /// Reads creditor claims for mass repayment; results come back as typed CreditorClaimDS tables.
+    /// Reads creditor claims for mass repayment; results come back as typed CreditorRegistryDS tables.
     /// </summary>
     class CreditorClaimAccess
     {
@@ -24,7 +24,7 @@ namespace App.DataExchange
         /// exclusion date, are included and are not archived. building_id is added to each row so
         /// callers can group claims by object.
         /// </summary>
-        public CreditorClaimDS GetOpenCreditorClaims(Guid manprocId)
+        public CreditorRegistryDS GetOpenCreditorClaims(Guid manprocId)
         {
             var sbSql = new StringBuilder();
             sbSql.Append("SELECT CC.*, B.building_id as building_id FROM ");
@@ -46,7 +46,7 @@ namespace App.DataExchange
 
                     adapter.TableMappings.Add("Table", "CreditorClaim");
 
-                    var dataset = new CreditorClaimDS();
+                    var dataset = new CreditorRegistryDS();
 
                     adapter.SelectCommand = command;
 
@@ -87,7 +87,7 @@ namespace App.DataExchange
 
                     adapter.TableMappings.Add("Table", "CreditorClaim");
 
-                    var dataset = new CreditorClaimDS();
+                    var dataset = new CreditorRegistryDS();
 
                     adapter.SelectCommand = command;
 

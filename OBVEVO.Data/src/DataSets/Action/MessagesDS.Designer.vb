@@ -169,13 +169,23 @@ Partial Public Class MessagesDS
         
         Private columnis_readed As System.Data.DataColumn
         
+        Private columnis_deleted As System.Data.DataColumn
+        
         Private columnmessage_id As System.Data.DataColumn
         
         Private columnobject_id As System.Data.DataColumn
         
         Private columnobject_type As System.Data.DataColumn
         
+        Private columnobject_date As System.Data.DataColumn
+        
+        Private columnreference_id As System.Data.DataColumn
+        
         Private columntitle As System.Data.DataColumn
+        
+        Private columntype As System.Data.DataColumn
+        
+        Private columnuser_id As System.Data.DataColumn
         
         Public Sub New()
             MyBase.New()
@@ -224,6 +234,12 @@ Partial Public Class MessagesDS
             End Get
         End Property
         
+        Public ReadOnly Property is_deletedColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnis_deleted
+            End Get
+        End Property
+        
         Public ReadOnly Property message_idColumn() As System.Data.DataColumn
             Get
                 Return Me.columnmessage_id
@@ -242,9 +258,33 @@ Partial Public Class MessagesDS
             End Get
         End Property
         
+        Public ReadOnly Property object_dateColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnobject_date
+            End Get
+        End Property
+        
+        Public ReadOnly Property reference_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnreference_id
+            End Get
+        End Property
+        
         Public ReadOnly Property titleColumn() As System.Data.DataColumn
             Get
                 Return Me.columntitle
+            End Get
+        End Property
+        
+        Public ReadOnly Property typeColumn() As System.Data.DataColumn
+            Get
+                Return Me.columntype
+            End Get
+        End Property
+        
+        Public ReadOnly Property user_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnuser_id
             End Get
         End Property
         
@@ -266,12 +306,13 @@ Partial Public Class MessagesDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddMessagesRow(ByVal date_created As Date, ByVal is_readed As Boolean, ByVal message_id As System.Guid, ByVal object_id As System.Guid, ByVal object_type As Short, ByVal title As String) As MessagesRow
+        Public Overloads Function AddMessagesRow(ByVal date_created As Date, ByVal is_readed As Boolean, ByVal is_deleted As Boolean, ByVal message_id As System.Guid, ByVal object_id As System.Guid, ByVal object_type As Short, ByVal object_date As Date, ByVal reference_id As String, ByVal title As String, ByVal type As Short, ByVal user_id As System.Guid) As MessagesRow
             Dim rowMessagesRow As MessagesRow = CType(Me.NewRow,MessagesRow)
-            rowMessagesRow.ItemArray = New Object() {date_created, is_readed, message_id, object_id, object_type, title}
+            rowMessagesRow.ItemArray = New Object() {date_created, is_readed, is_deleted, message_id, object_id, object_type, object_date, reference_id, title, type, user_id}
             Me.Rows.Add(rowMessagesRow)
             Return rowMessagesRow
         End Function
+        
         Public Overrides Function Clone() As System.Data.DataTable
             Dim cln As MessagesDataTable = CType(MyBase.Clone,MessagesDataTable)
             cln.InitVars
@@ -285,10 +326,15 @@ Partial Public Class MessagesDS
         Friend Sub InitVars()
             Me.columndate_created = Me.Columns("date_created")
             Me.columnis_readed = Me.Columns("is_readed")
+            Me.columnis_deleted = Me.Columns("is_deleted")
             Me.columnmessage_id = Me.Columns("message_id")
             Me.columnobject_id = Me.Columns("object_id")
             Me.columnobject_type = Me.Columns("object_type")
+            Me.columnobject_date = Me.Columns("object_date")
+            Me.columnreference_id = Me.Columns("reference_id")
             Me.columntitle = Me.Columns("title")
+            Me.columntype = Me.Columns("type")
+            Me.columnuser_id = Me.Columns("user_id")
         End Sub
         
         Private Sub InitClass()
@@ -296,14 +342,24 @@ Partial Public Class MessagesDS
             Me.Columns.Add(Me.columndate_created)
             Me.columnis_readed = New System.Data.DataColumn("is_readed", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnis_readed)
+            Me.columnis_deleted = New System.Data.DataColumn("is_deleted", GetType(Boolean), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnis_deleted)
             Me.columnmessage_id = New System.Data.DataColumn("message_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnmessage_id)
             Me.columnobject_id = New System.Data.DataColumn("object_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnobject_id)
             Me.columnobject_type = New System.Data.DataColumn("object_type", GetType(Short), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnobject_type)
+            Me.columnobject_date = New System.Data.DataColumn("object_date", GetType(Date), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnobject_date)
+            Me.columnreference_id = New System.Data.DataColumn("reference_id", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnreference_id)
             Me.columntitle = New System.Data.DataColumn("title", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntitle)
+            Me.columntype = New System.Data.DataColumn("type", GetType(Short), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columntype)
+            Me.columnuser_id = New System.Data.DataColumn("user_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnuser_id)
         End Sub
         
         Public Function NewMessagesRow() As MessagesRow
@@ -388,6 +444,19 @@ Partial Public Class MessagesDS
             End Set
         End Property
         
+        Public Property is_deleted() As Boolean
+            Get
+                Try 
+                    Return CType(Me(Me.tableMessages.is_deletedColumn),Boolean)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableMessages.is_deletedColumn) = value
+            End Set
+        End Property
+        
         Public Property message_id() As System.Guid
             Get
                 Try 
@@ -427,6 +496,32 @@ Partial Public Class MessagesDS
             End Set
         End Property
         
+        Public Property object_date() As Date
+            Get
+                Try 
+                    Return CType(Me(Me.tableMessages.object_dateColumn),Date)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableMessages.object_dateColumn) = value
+            End Set
+        End Property
+        
+        Public Property reference_id() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableMessages.reference_idColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableMessages.reference_idColumn) = value
+            End Set
+        End Property
+        
         Public Property title() As String
             Get
                 Try 
@@ -437,6 +532,32 @@ Partial Public Class MessagesDS
             End Get
             Set
                 Me(Me.tableMessages.titleColumn) = value
+            End Set
+        End Property
+        
+        Public Property type() As Short
+            Get
+                Try 
+                    Return CType(Me(Me.tableMessages.typeColumn),Short)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableMessages.typeColumn) = value
+            End Set
+        End Property
+        
+        Public Property user_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableMessages.user_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableMessages.user_idColumn) = value
             End Set
         End Property
         
@@ -454,6 +575,14 @@ Partial Public Class MessagesDS
         
         Public Sub Setis_readedNull()
             Me(Me.tableMessages.is_readedColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isis_deletedNull() As Boolean
+            Return Me.IsNull(Me.tableMessages.is_deletedColumn)
+        End Function
+        
+        Public Sub Setis_deletedNull()
+            Me(Me.tableMessages.is_deletedColumn) = System.Convert.DBNull
         End Sub
         
         Public Function Ismessage_idNull() As Boolean
@@ -480,12 +609,44 @@ Partial Public Class MessagesDS
             Me(Me.tableMessages.object_typeColumn) = System.Convert.DBNull
         End Sub
         
+        Public Function Isobject_dateNull() As Boolean
+            Return Me.IsNull(Me.tableMessages.object_dateColumn)
+        End Function
+        
+        Public Sub Setobject_dateNull()
+            Me(Me.tableMessages.object_dateColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isreference_idNull() As Boolean
+            Return Me.IsNull(Me.tableMessages.reference_idColumn)
+        End Function
+        
+        Public Sub Setreference_idNull()
+            Me(Me.tableMessages.reference_idColumn) = System.Convert.DBNull
+        End Sub
+        
         Public Function IstitleNull() As Boolean
             Return Me.IsNull(Me.tableMessages.titleColumn)
         End Function
         
         Public Sub SettitleNull()
             Me(Me.tableMessages.titleColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function IstypeNull() As Boolean
+            Return Me.IsNull(Me.tableMessages.typeColumn)
+        End Function
+        
+        Public Sub SettypeNull()
+            Me(Me.tableMessages.typeColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isuser_idNull() As Boolean
+            Return Me.IsNull(Me.tableMessages.user_idColumn)
+        End Function
+        
+        Public Sub Setuser_idNull()
+            Me(Me.tableMessages.user_idColumn) = System.Convert.DBNull
         End Sub
     End Class
     

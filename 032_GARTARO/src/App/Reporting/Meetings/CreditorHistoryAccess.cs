@@ -46,7 +46,7 @@ namespace App.Reporting.Meetings
         /// Inserts every row added to the dataset in one ReadCommitted transaction, so either all
         /// repayments are stored or none. Any failure rolls back and is wrapped in a DAOException.
         /// </summary>
-        public void InsertClaimHistories(CreditorClaimHistoryDS creditorClaimHistoryDS)
+        public void InsertClaimHistories(CreditorRegistryDS creditorClaimHistoryDS)
         {
             var sbSql = new StringBuilder();
             sbSql.Append("INSERT INTO CreditorClaimHistory ");

@@ -791,8 +791,8 @@ namespace GARTARO.Data.CS
 		    decimal sum = claim.WillBeRepaid.HasValue ? claim.WillBeRepaid.Value : 0.00m;
 		    string insertCommand = "INSERT INTO CreditorClaimHistory (hist_id, claim_id, number_line, [comment], date_in, date_paid, [note], [percent], sum_rest, link_to_next, sum_paid,root_id,outcome_id) VALUES (@hist_id,@claim_id,@number_line,@comment,@date_in,@date_paid,@note,@percent,@sum_rest,@link_to_next,@sum_paid,@root_id,@outcome_id)";
 		    string insertPostrginersqlCommand = "INSERT INTO CreditorClaimHistory (hist_id, claim_id, number_line, comment, date_in, date_paid, note, percent, sum_rest, link_to_next, sum_paid,root_id,outcome_id) VALUES (@hist_id,@claim_id,@number_line,@comment,@date_in,@date_paid,@note,@percent,@sum_rest,@link_to_next,@sum_paid,@root_id,@outcome_id)";
-		    CreditorClaimHistoryDS ds = new CreditorClaimHistoryDS();
-            CreditorClaimHistoryDS.CreditorClaimHistoryRow row = ds.CreditorClaimHistory.NewCreditorClaimHistoryRow();
+		    CreditorRegistryDS ds = new CreditorRegistryDS();
+            CreditorRegistryDS.CreditorClaimHistoryRow row = ds.CreditorClaimHistory.NewCreditorClaimHistoryRow();
             
             row.hist_id = Guid.NewGuid ();
             row.claim_id = claim.ClaimId;
@@ -1169,8 +1169,8 @@ INSERT INTO AccountTransaction (
   @notes, @deptor_account_id,@payer,@payment_date,
   @payment_basing,@is_outcome_on_procedure,@outcome_is_confirmed,
   @cur_claim_id,@merge_id, @payer_inn)";
-	        AccountTransactionDS ds = new AccountTransactionDS();
-            AccountTransactionDS.AccountTransactionRow row = ds.AccountTransaction.NewAccountTransactionRow();
+	        AccountDS ds = new AccountDS();
+            AccountDS.AccountTransactionRow row = ds.AccountTransaction.NewAccountTransactionRow();
             row.transaction_id = Guid.NewGuid();
             row.account_id = accountTransaction.AccountId;
             row.transaction_type = accountTransaction.TransactionType;

@@ -18,7 +18,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.BO
         private readonly global::BuildingData.BuildingAccess _buildingDAO;
         private readonly global::App.Reporting.Meetings.CreditorHistoryAccess _creditorClaimHistoryDAO;
         private readonly Guid[] _repaymentIds;
-        private readonly CreditorClaimDS.CreditorClaimRow[] _notPaidclaims;
+        private readonly CreditorRegistryDS.CreditorClaimRow[] _notPaidclaims;
         private readonly Guid _manprocId;
         private readonly IDbConnection _conn;
 
@@ -95,10 +95,10 @@ namespace GARTARO.Data.CS.BuildingDeveloper.BO
         /// </summary>
         /// <param name="claims"></param>
         /// <param name="claimInfo"></param>
-        public void CreateMassRepayments(IEnumerable<CreditorClaimDS.CreditorClaimRow> claims, 
+        public void CreateMassRepayments(IEnumerable<CreditorRegistryDS.CreditorClaimRow> claims, 
             CreditorClaimHistory claimInfo)
         {
-            var dataset = new CreditorClaimHistoryDS();
+            var dataset = new CreditorRegistryDS();
             var maxNumberOfLine = GetMaxNumberLine(claims);
 
             foreach (var claimsGroupedByIsclaimGroupIdIsNull in claims.GroupBy(g => g.Isclaim_group_idNull()))
@@ -165,7 +165,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.BO
         /// <param name="claimRow"></param>
         /// <param name="repayment"></param>
         /// <param name="numberLine"></param>
-        private void CreateCreditorClaimHistoryFromClaimRow(CreditorClaimHistoryDS claimsHistory, CreditorClaimDS.CreditorClaimRow claimRow, CreditorClaimHistory repayment, long numberLine)
+        private void CreateCreditorClaimHistoryFromClaimRow(CreditorRegistryDS claimsHistory, CreditorRegistryDS.CreditorClaimRow claimRow, CreditorClaimHistory repayment, long numberLine)
         {
             var creditorClaimHistoryRow = claimsHistory.CreditorClaimHistory.NewCreditorClaimHistoryRow();
             // Mapped first, so the fields set after it override values from the repayment info.
@@ -184,7 +184,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.BO
         /// </summary>
         /// <param name="claims"></param>
         /// <returns></returns>
-        private Dictionary<Guid, long> GetMaxNumberLine(IEnumerable<CreditorClaimDS.CreditorClaimRow> claims)
+        private Dictionary<Guid, long> GetMaxNumberLine(IEnumerable<CreditorRegistryDS.CreditorClaimRow> claims)
         {
             var results = new Dictionary<Guid, long>();
             foreach (var buildingId in claims.Select(eColumn => eColumn.building_id).Distinct())

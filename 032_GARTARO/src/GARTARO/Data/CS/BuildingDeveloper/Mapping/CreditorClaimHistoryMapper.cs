@@ -10,7 +10,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.Mapping
         /// Each nullable column is checked with its Is…Null method before it is read, so DBNull
         /// becomes a null property.
         /// </summary>
-        public static CreditorClaimHistory Map(this CreditorClaimHistoryDS.CreditorClaimHistoryRow row) => new CreditorClaimHistory()
+        public static CreditorClaimHistory Map(this CreditorRegistryDS.CreditorClaimHistoryRow row) => new CreditorClaimHistory()
         {
             Id = row.hist_id,
             ClaimId = row.claim_id,
@@ -34,7 +34,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.Mapping
         /// therefore leaves that column unchanged: its default on a new row, or its old value on a
         /// reused one.
         /// </summary>
-        public static CreditorClaimHistoryDS.CreditorClaimHistoryRow Map(this CreditorClaimHistory claimHist, CreditorClaimHistoryDS.CreditorClaimHistoryRow row)
+        public static CreditorRegistryDS.CreditorClaimHistoryRow Map(this CreditorClaimHistory claimHist, CreditorRegistryDS.CreditorClaimHistoryRow row)
         {
             row.hist_id = claimHist.Id;
             row.claim_id = claimHist.ClaimId;

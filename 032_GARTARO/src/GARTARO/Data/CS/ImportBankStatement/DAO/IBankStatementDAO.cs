@@ -22,15 +22,15 @@ namespace GARTARO.Data.CS.ImportBankStatement.DAO
         /// Поиск операции по сумме, дате и номеру документа 
         /// (если таковых нет, то по сумме и дате с пустым номером документа)
         /// </summary>
-        AccountTransactionDS GetAccountTransactionsBySumAndDateAndDocNumberAndAccountId(Guid manprocId, decimal sum, DateTime date, string docNumber, Guid accountId);
+        AccountDS GetAccountTransactionsBySumAndDateAndDocNumberAndAccountId(Guid manprocId, decimal sum, DateTime date, string docNumber, Guid accountId);
         /// <summary>
         /// Получить список исходящих операций по счету, сумме и процедуре
         /// </summary>
-        AccountTransactionDS GetNotConfirmedOutcomesByManprocIdAndSumAndAccountId(Guid manprocID, decimal sum, Guid accountId);
+        AccountDS GetNotConfirmedOutcomesByManprocIdAndSumAndAccountId(Guid manprocID, decimal sum, Guid accountId);
         /// <summary>
         /// Сохранение информации о выписке
         /// </summary>
-        void SaveBankStatementInfo(CreditorRegistryDS registryDS, CreditorClaimDS claimsDS, AccountTransactionDS addingAccountTransactionsDS, AccountTransactionDS updatingAccountTransactionDS, CreditorClaimHistoryDS historyDS);
+        void SaveBankStatementInfo(CreditorRegistryDS registryDS, CreditorRegistryDS claimsDS, AccountDS addingAccountTransactionsDS, AccountDS updatingAccountTransactionDS, CreditorRegistryDS historyDS);
         /// <summary>
         /// получение списка cчетов для выписки
         /// </summary>
@@ -54,7 +54,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.DAO
         /// <summary>
         /// Выбор операции по id
         /// </summary>
-        AccountTransactionDS GetAccountTransactionById(Guid transactionId);
+        AccountDS GetAccountTransactionById(Guid transactionId);
         /// <summary>
         /// Сохранение лога подтверждения операций 
         /// </summary>

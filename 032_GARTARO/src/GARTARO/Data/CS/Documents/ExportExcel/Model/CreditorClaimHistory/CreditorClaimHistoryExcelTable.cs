@@ -238,7 +238,7 @@ namespace GARTARO.Data.CS.Documents.ExportExcel.Model.CreditorClaimHistory
                             ClaimSum = histRow.ClaimSum
                         };
 
-                        CreditorClaimDS claimDS = CreditorClaimBO.GetByClaimGroupId(histRow.ClaimGroupId);
+                        CreditorRegistryDS claimDS = CreditorClaimBO.GetByClaimGroupId(histRow.ClaimGroupId);
                         foreach (CreditorClaimRow claim in claimDS.CreditorClaim)
                         {
                             // The claim that opened the group is skipped so that it does not also
