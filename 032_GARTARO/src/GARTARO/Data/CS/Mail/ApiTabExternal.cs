@@ -161,7 +161,7 @@ namespace GARTARO.Data.CS.Mail
 
                     // Any failure, including a null response, sets the status to Error before the
                     // page is told.
-                    Model.Status = LetterTracking.Status.Error;
+                    Model.Status = LetterTracking.Status.SendError;
 
                     if (response == null || string.IsNullOrEmpty(response.Message))
                     {

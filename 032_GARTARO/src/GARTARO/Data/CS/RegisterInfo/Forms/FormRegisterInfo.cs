@@ -6,7 +6,7 @@ using System.Windows.Forms;
 using GARTARO.Data.CS.RegisterInfo.BO;
 using GARTARO.Data.CS.RegisterInfo.Contollers;
 using GARTARO.Data.CS.RegisterInfo.Models;
-using OBVEVO.Data.MailDS;
+using static OBVEVO.Data.MailDS;
 using OBVEVO.WebForms;
 using OBVEVO.WebForms.Helpers;
 using System;
