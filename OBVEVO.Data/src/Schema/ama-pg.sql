@@ -213,8 +213,8 @@ CREATE TABLE ActionList (
     procedure_id uuid,
     recommendations text,
     skip_days integer,
-    skip_months text,
-    work_days text,
+    skip_months integer,
+    work_days boolean,
     PRIMARY KEY (action_id)
 );
 CREATE TABLE ActionDocument (

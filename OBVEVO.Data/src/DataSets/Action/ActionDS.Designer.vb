@@ -370,8 +370,8 @@ Partial Public Class ActionDS
                     ByVal procedure_id As System.Guid,  _
                     ByVal recommendations As String,  _
                     ByVal skip_days As Integer,  _
-                    ByVal skip_months As String,  _
-                    ByVal work_days As String) As ActionRow
+                    ByVal skip_months As Integer,  _
+                    ByVal work_days As Boolean) As ActionRow
             Dim rowActionRow As ActionRow = CType(Me.NewRow,ActionRow)
             rowActionRow.ItemArray = New Object() {action_id, c_date, custom, deadline, deadline_desc, description, from_date, manager_id, manproc_id, name, preposition_of_time, priority, procedure_id, recommendations, skip_days, skip_months, work_days}
             Me.Rows.Add(rowActionRow)
@@ -438,9 +438,9 @@ Partial Public Class ActionDS
             Me.Columns.Add(Me.columnrecommendations)
             Me.columnskip_days = New System.Data.DataColumn("skip_days", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnskip_days)
-            Me.columnskip_months = New System.Data.DataColumn("skip_months", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnskip_months = New System.Data.DataColumn("skip_months", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnskip_months)
-            Me.columnwork_days = New System.Data.DataColumn("work_days", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnwork_days = New System.Data.DataColumn("work_days", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnwork_days)
         End Sub
         
@@ -695,10 +695,10 @@ Partial Public Class ActionDS
             End Set
         End Property
         
-        Public Property skip_months() As String
+        Public Property skip_months() As Integer
             Get
                 Try 
-                    Return CType(Me(Me.tableAction.skip_monthsColumn),String)
+                    Return CType(Me(Me.tableAction.skip_monthsColumn),Integer)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
@@ -708,10 +708,10 @@ Partial Public Class ActionDS
             End Set
         End Property
         
-        Public Property work_days() As String
+        Public Property work_days() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableAction.work_daysColumn),String)
+                    Return CType(Me(Me.tableAction.work_daysColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
