@@ -6,9 +6,10 @@ using OBVEVO.SharpUtils.Actions;
 using OBVEVO.Domain.Procedures;
 using GARTARO.Domain;
 using Newtonsoft.Json;
-using GARTARO.Data.CS.ProcedureRegister.Dataset;
+using OBVEVO.Data;
 using GARTARO.Data.CS.ProcedureRegister.DAO;
 using GARTARO.Data.CS;
+using Common = GARTARO.Data.CS.Common;
 using System.Runtime;
 using OBVEVO.Common;
 

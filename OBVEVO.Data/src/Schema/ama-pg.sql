@@ -213,8 +213,8 @@ CREATE TABLE ActionList (
     procedure_id uuid,
     recommendations text,
     skip_days integer,
-    skip_months text,
-    work_days text,
+    skip_months integer,
+    work_days boolean,
     PRIMARY KEY (action_id)
 );
 CREATE TABLE ActionDocument (
@@ -1893,3 +1893,7 @@ ALTER TABLE ItemList ALTER COLUMN category_id TYPE integer USING NULL,
     ALTER COLUMN bidding_stage_id TYPE integer USING NULL,
     ALTER COLUMN recepient_all TYPE boolean USING recepient_all::boolean,
     ALTER COLUMN recepient_pro TYPE boolean USING recepient_pro::boolean;
+-- The reminder a procedure registration writes (032 MessageNotifier): its kind, due date and reference.
+ALTER TABLE Messages ADD COLUMN IF NOT EXISTS type smallint;
+ALTER TABLE Messages ADD COLUMN IF NOT EXISTS object_date timestamp;
+ALTER TABLE Messages ADD COLUMN IF NOT EXISTS reference_id text;
