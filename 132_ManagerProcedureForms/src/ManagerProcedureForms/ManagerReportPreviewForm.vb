@@ -160,7 +160,7 @@ Namespace ManagerProcedureForms
 
 #End Region
 
-        Public Function GetViewContent(Optional assport As String = "") As String Implements IPreviewDataExternal.GetViewContent
+        Public Function GetViewContent(Optional assport As String = "") As String Implements IManagerReportPreviewExternal.GetViewContent
             ' Part of the shared preview interface that this form does not serve. Any call from
             ' the page throws.
             Throw New NotSupportedException()
@@ -171,7 +171,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Настраиваем видимость секций, отображаемой в Preview-отчете
         ''' </summary>
-        Public Function GetReportPreviewOptions() As String Implements IPreviewDataExternal.GetReportPreviewOptions
+        Public Function GetReportPreviewOptions() As String Implements IManagerReportPreviewExternal.GetReportPreviewOptions
             ' Section visibility depends on the procedure row, so a missing row throws instead of
             ' returning default options.
             Return JsonConvert.SerializeObject(ManagerReportSettingHelper.GetManagerReportSettings(ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)))
@@ -180,7 +180,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Достаем is_expanded из manager_report_personal_settings
         ''' </summary>
-        Public Function GetSectionsSettings() As String Implements IPreviewDataExternal.GetSectionsSettings
+        Public Function GetSectionsSettings() As String Implements IManagerReportPreviewExternal.GetSectionsSettings
             ' Returns the raw JSON that the page stored earlier through SaveSectionsSettingsInDB,
             ' or an empty string when nothing was saved yet. The page must accept both.
             Dim mpr = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
@@ -193,7 +193,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Сохраняем is_expanded из manager_report_personal_settings в БД
         ''' </summary>
-        Public Sub SaveSectionsSettingsInDB(settings As String) Implements IPreviewDataExternal.SaveSectionsSettingsInDB
+        Public Sub SaveSectionsSettingsInDB(settings As String) Implements IManagerReportPreviewExternal.SaveSectionsSettingsInDB
             Dim PgCon As IDbConnection = Nothing
             Try
                 ' On PostgreSQL a dedicated connection is opened for this read. Otherwise the
@@ -217,7 +217,7 @@ Namespace ManagerProcedureForms
 
 #End Region
 
-        Public Function GetFoldersForReportDocs() As String Implements IPreviewDataExternal.GetFoldersForReportDocs
+        Public Function GetFoldersForReportDocs() As String Implements IManagerReportPreviewExternal.GetFoldersForReportDocs
             ' The folder is created on demand, so the path handed to the page normally exists by
             ' the time it is used.
             Dim pathToCurrentFile = AttachedFileHelper.GetCurrentFilesPath(_manProcId, False)
@@ -231,11 +231,11 @@ Namespace ManagerProcedureForms
             Return String.Empty
         End Function
 
-        Public Function GetPathForArbitr(arbitrFolderName As String) As String Implements IPreviewDataExternal.GetPathForArbitr
+        Public Function GetPathForArbitr(arbitrFolderName As String) As String Implements IManagerReportPreviewExternal.GetPathForArbitr
             Return _MReportController.GetReportFullPath(_manProcId, arbitrFolderName)
         End Function
 
-        Public Function GetOpenMassReportVisibility() As Boolean Implements IPreviewDataExternal.GetOpenMassReportVisibility
+        Public Function GetOpenMassReportVisibility() As Boolean Implements IManagerReportPreviewExternal.GetOpenMassReportVisibility
             Return _IsNotWorkWithUs
         End Function
 
@@ -243,14 +243,14 @@ Namespace ManagerProcedureForms
         ''' Like every RunFunc call, this returns a command id at once. The Yes/No answer reaches
         ''' the page later through window.externalObj.success with that id.
         ''' </summary>
-        Public Function AlertYesNo(text As String) As String Implements IPreviewDataExternal.AlertYesNo
+        Public Function AlertYesNo(text As String) As String Implements IManagerReportPreviewExternal.AlertYesNo
             Return RunFunc(Function() ToJson(_MReportController.AlertYesNo(Me, text)))
         End Function
 
         ''' <summary>
         ''' Получение текущего статуса отчета
         ''' </summary>
-        Public Function GetReportStatus() As String Implements IPreviewDataExternal.GetReportStatus
+        Public Function GetReportStatus() As String Implements IManagerReportPreviewExternal.GetReportStatus
             ' The whole report object is serialized, so the page receives every public property of
             ' it.
             Dim report = _MReportController.GetByManProcId(_manProcId)
@@ -258,14 +258,14 @@ Namespace ManagerProcedureForms
             Return JsonConvert.SerializeObject(report)
         End Function
 
-        Public Function IsAMALite() As String Implements IPreviewDataExternal.IsAMALite
+        Public Function IsAMALite() As String Implements IManagerReportPreviewExternal.IsAMALite
             Return JsonConvert.SerializeObject(OBVEVO.Common.Common.g_IsLite)
         End Function
 
         ''' <summary>
         ''' Дата окончания поддержки
         ''' </summary>
-        Public Function GetSupportActive() As String Implements IPreviewDataExternal.GetSupportActive
+        Public Function GetSupportActive() As String Implements IManagerReportPreviewExternal.GetSupportActive
             ' The support date is refreshed before the comparison. Support counts as active
             ' through the whole last day, because only the date parts are compared.
             WorkspaceState.MaxSupportDateGetExecute()
@@ -275,7 +275,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Показывает предупреждение о неактивной поддержке
         ''' </summary>
-        Public Function ShowShowInactiveSupportWarning() As String Implements IPreviewDataExternal.ShowShowInactiveSupportWarning
+        Public Function ShowShowInactiveSupportWarning() As String Implements IManagerReportPreviewExternal.ShowShowInactiveSupportWarning
             ' RunAction runs on a pool thread. The modal dialog is marshalled to the UI thread
             ' with Invoke, and the command completes only after the dialog is closed.
             Return RunAction(
@@ -292,7 +292,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Обновление даты утверждения отчета
         ''' </summary>
-        Public Sub UpdateReportApproveDate(reportJson As String) Implements IPreviewDataExternal.UpdateReportApproveDate
+        Public Sub UpdateReportApproveDate(reportJson As String) Implements IManagerReportPreviewExternal.UpdateReportApproveDate
             ' The approve date is always replaced with the local current time, whatever value the
             ' page sent.
             Dim currReport As OBVEVO.Domain.MassReport.Report = JsonConvert.DeserializeObject(Of OBVEVO.Domain.MassReport.Report)(reportJson)
@@ -302,7 +302,7 @@ Namespace ManagerProcedureForms
             Refresh()
         End Sub
 
-        Public Sub CatchReportAction(action As String) Implements IPreviewDataExternal.CatchReportAction
+        Public Sub CatchReportAction(action As String) Implements IManagerReportPreviewExternal.CatchReportAction
             ' The page sends the action as JSON. The controller handles it without an owner
             ' window, and the form is repainted afterwards.
             Dim reportAction As OBVEVO.Domain.MassReport.MassReportAction = JsonConvert.DeserializeObject(Of OBVEVO.Domain.MassReport.MassReportAction)(action)
@@ -313,7 +313,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Вызов справки с действиями на форме отчета
         ''' </summary>
-        Public Sub OpenInstruction(auType As String) Implements IPreviewDataExternal.OpenInstruction
+        Public Sub OpenInstruction(auType As String) Implements IManagerReportPreviewExternal.OpenInstruction
             Dim url As String
 
             ' Only the restructuring procedure type, compared case-insensitively, opens the
@@ -326,7 +326,7 @@ Namespace ManagerProcedureForms
             OpenSite(url)
         End Sub
 
-        Public Function OpenAttachedDocsArbitrForm(reportJson As String) As String Implements IPreviewDataExternal.OpenAttachedDocsArbitrForm
+        Public Function OpenAttachedDocsArbitrForm(reportJson As String) As String Implements IManagerReportPreviewExternal.OpenAttachedDocsArbitrForm
             Return RunFunc(
                 Function()
                     ' Invoke blocks until the dialog closes, so isSaved is already set when it is
@@ -341,7 +341,7 @@ Namespace ManagerProcedureForms
                 End Function)
         End Function
 
-        Public Function OpenReportSentCreditorsForm(reportJson As String) As String Implements IPreviewDataExternal.OpenReportSentCreditorsForm
+        Public Function OpenReportSentCreditorsForm(reportJson As String) As String Implements IManagerReportPreviewExternal.OpenReportSentCreditorsForm
             Return RunAction(
                 Sub()
                     Invoke(
@@ -356,7 +356,7 @@ Namespace ManagerProcedureForms
 
 #Region "Методы которые вызываются по кнопкам в нижней панели"
 
-        Public Function PrepareDocumentsForMyArbitr() As String Implements IPreviewDataExternal.PrepareDocumentsForMyArbitr
+        Public Function PrepareDocumentsForMyArbitr() As String Implements IManagerReportPreviewExternal.PrepareDocumentsForMyArbitr
             Return RunAction(
                 Sub()
                     ' On failure the progress window is closed and a warning is shown. The
@@ -373,7 +373,7 @@ Namespace ManagerProcedureForms
                 End Sub)
         End Function
 
-        Public Function OpenDocSignForm() As String Implements IPreviewDataExternal.OpenDocSignForm
+        Public Function OpenDocSignForm() As String Implements IManagerReportPreviewExternal.OpenDocSignForm
             Return RunAction(
                 Sub()
                     ' The progress message is cleared in Finally, so it closes on success and on
@@ -404,15 +404,15 @@ Namespace ManagerProcedureForms
             End Try
         End Sub
 
-        Public Function GetCreditorRegistyContent() As String Implements IPreviewDataExternal.GetCreditorRegistyContent
+        Public Function GetCreditorRegistyContent() As String Implements IManagerReportPreviewExternal.GetCreditorRegistyContent
             Throw New NotSupportedException()
         End Function
 
-        Public Function GetCurrentRegistryContent() As String Implements IPreviewDataExternal.GetCurrentRegistryContent
+        Public Function GetCurrentRegistryContent() As String Implements IManagerReportPreviewExternal.GetCurrentRegistryContent
             Throw New NotSupportedException()
         End Function
 
-        Public Function GetHeaderInfo() As String Implements IPreviewDataExternal.GetHeaderInfo
+        Public Function GetHeaderInfo() As String Implements IManagerReportPreviewExternal.GetHeaderInfo
             ' FirstOrDefault is used here, but the following lines dereference the result. A
             ' procedure with no row or no debtor, manager or procedure record therefore throws.
             Dim manProcData = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure.FirstOrDefault
@@ -429,7 +429,7 @@ Namespace ManagerProcedureForms
             Return JsonConvert.SerializeObject(HeaderDataProvider.FillHeaderInfoFromManagerData(HeaderBO.GetTableByDocumentId(proposalsId, data, manProcData), documentId))
         End Function
 
-        Public Function OpenReportSettings() As String Implements IPreviewDataExternal.OpenReportSettings
+        Public Function OpenReportSettings() As String Implements IManagerReportPreviewExternal.OpenReportSettings
             Return RunAction(
                 Sub()
                     ' Hidden tabs are removed and the report tab is selected before procedure-type
@@ -448,7 +448,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Открытие отчёта
         ''' </summary>
-        Public Sub OpenReport(reportJsonString As String) Implements IPreviewDataExternal.OpenReport
+        Public Sub OpenReport(reportJsonString As String) Implements IManagerReportPreviewExternal.OpenReport
             ' The page passes the report as JSON, and it must deserialize into the mass report
             ' model.
             Dim report As OBVEVO.Domain.MassReport.Report = JsonConvert.DeserializeObject(Of OBVEVO.Domain.MassReport.Report)(reportJsonString)
@@ -460,7 +460,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Метод открывает список массовых отчётов
         ''' </summary>
-        Public Function OpenMassReportForm() As String Implements IPreviewDataExternal.OpenMassReportForm
+        Public Function OpenMassReportForm() As String Implements IManagerReportPreviewExternal.OpenMassReportForm
             ' This check runs on the calling thread before the command is queued. Only one mass
             ' report list window can be open at a time, and a second request just shows a notice.
             Dim formMassReportIsOpened = False
@@ -490,7 +490,7 @@ Namespace ManagerProcedureForms
 
 #End Region
 
-        Public Function GetManagerSign() As String Implements IPreviewDataExternal.GetManagerSign
+        Public Function GetManagerSign() As String Implements IManagerReportPreviewExternal.GetManagerSign
             Dim managerSign = ManagerBO.GetById(ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0).manager_id).Manager(0)
             Dim base64String As String
 
@@ -513,7 +513,7 @@ Namespace ManagerProcedureForms
             Return base64String
         End Function
 
-        Public Sub SendStatistic(auType As String) Implements IPreviewDataExternal.SendStatistic
+        Public Sub SendStatistic(auType As String) Implements IManagerReportPreviewExternal.SendStatistic
             Dim controller = DirectCast(AMABaseController.Instance, MainController)
             ' Only this exact lowercase type value sends a statistic. Every other value is ignored
             ' without error.
@@ -522,7 +522,7 @@ Namespace ManagerProcedureForms
             End If
         End Sub
 
-        Public Sub SendStatisticToDatamart(sectionNumber As Integer) Implements IPreviewDataExternal.SendStatisticToDatamart
+        Public Sub SendStatisticToDatamart(sectionNumber As Integer) Implements IManagerReportPreviewExternal.SendStatisticToDatamart
             Dim statisticSection As DMStatisticSections
 
             ' Negative numbers are rejected. Enum.TryParse accepts any other numeric string that
@@ -1182,7 +1182,7 @@ Namespace ManagerProcedureForms
 
 #Region "Открытие форм редактирования"
 
-        Public Function OpenManagerProps() As String Implements IPreviewDataExternal.OpenManagerProps
+        Public Function OpenManagerProps() As String Implements IManagerReportPreviewExternal.OpenManagerProps
             ' Each Open method returns a fresh callback id at once. The page keeps it and waits
             ' for window.externalObj.success with the same id when the dialog finishes.
             Dim callbackId = Guid.NewGuid()
@@ -1191,7 +1191,7 @@ Namespace ManagerProcedureForms
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerProcedurePropsMainTab() As String Implements IPreviewDataExternal.OpenManagerProcedurePropsMainTab
+        Public Function OpenManagerProcedurePropsMainTab() As String Implements IManagerReportPreviewExternal.OpenManagerProcedurePropsMainTab
             Dim callbackId = Guid.NewGuid()
             Try
                 Dim args = New BwFormArgs(callbackId, "OpenManagerProcedureProps", "MainTab", String.Empty)
@@ -1201,7 +1201,7 @@ Namespace ManagerProcedureForms
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerProcedurePropsMainTabRestructuring() As String Implements IPreviewDataExternal.OpenManagerProcedurePropsMainTabRestructuring
+        Public Function OpenManagerProcedurePropsMainTabRestructuring() As String Implements IManagerReportPreviewExternal.OpenManagerProcedurePropsMainTabRestructuring
             Dim callbackId = Guid.NewGuid()
             Try
                 Dim args = New BwFormArgs(callbackId, "OpenManagerProcedureProps", "MainTab", "Restructuring")
@@ -1211,77 +1211,77 @@ Namespace ManagerProcedureForms
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerProcedurePropsInventoryInfo() As String Implements IPreviewDataExternal.OpenManagerProcedurePropsInventoryInfo
+        Public Function OpenManagerProcedurePropsInventoryInfo() As String Implements IManagerReportPreviewExternal.OpenManagerProcedurePropsInventoryInfo
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenManagerProcedureProps", "OtherTab", "Inventory")
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerProcedurePropsEstimateInfo() As String Implements IPreviewDataExternal.OpenManagerProcedurePropsEstimateInfo
+        Public Function OpenManagerProcedurePropsEstimateInfo() As String Implements IManagerReportPreviewExternal.OpenManagerProcedurePropsEstimateInfo
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenManagerProcedureProps", "OtherTab", "Estimate")
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerProcedurePropsRegistryOwner() As String Implements IPreviewDataExternal.OpenManagerProcedurePropsRegistryOwner
+        Public Function OpenManagerProcedurePropsRegistryOwner() As String Implements IManagerReportPreviewExternal.OpenManagerProcedurePropsRegistryOwner
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenManagerProcedureProps", "OtherTab", "RegistryHolder")
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerProcedurePropsRegistrySummary() As String Implements IPreviewDataExternal.OpenManagerProcedurePropsRegistrySummary
+        Public Function OpenManagerProcedurePropsRegistrySummary() As String Implements IManagerReportPreviewExternal.OpenManagerProcedurePropsRegistrySummary
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenManagerProcedureProps", "PublishInfo", String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OperCreditorRegistryDataAboutTK() As String Implements IPreviewDataExternal.OperCreditorRegistryDataAboutTK
+        Public Function OperCreditorRegistryDataAboutTK() As String Implements IManagerReportPreviewExternal.OperCreditorRegistryDataAboutTK
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenRegistryDataForm", String.Empty, String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerProcedurePropsManagerTeamTab() As String Implements IPreviewDataExternal.OpenManagerProcedurePropsManagerTeamTab
+        Public Function OpenManagerProcedurePropsManagerTeamTab() As String Implements IManagerReportPreviewExternal.OpenManagerProcedurePropsManagerTeamTab
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenManagerProcedureProps", "ManagerTeamTab", String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function EditFAResults() As String Implements IPreviewDataExternal.EditFAResults
+        Public Function EditFAResults() As String Implements IManagerReportPreviewExternal.EditFAResults
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "EditFAResults", String.Empty, String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerProcedurePropsAppealsTab() As String Implements IPreviewDataExternal.OpenManagerProcedurePropsAppealsTab
+        Public Function OpenManagerProcedurePropsAppealsTab() As String Implements IManagerReportPreviewExternal.OpenManagerProcedurePropsAppealsTab
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenManagerProcedureProps", "AppealsTab", String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerProcedurePropsMeasureTab() As String Implements IPreviewDataExternal.OpenManagerProcedurePropsMeasureTab
+        Public Function OpenManagerProcedurePropsMeasureTab() As String Implements IManagerReportPreviewExternal.OpenManagerProcedurePropsMeasureTab
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenManagerProcedureProps", "MeasureTab", String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerProcedurePropsMemoTab() As String Implements IPreviewDataExternal.OpenManagerProcedurePropsMemoTab
+        Public Function OpenManagerProcedurePropsMemoTab() As String Implements IManagerReportPreviewExternal.OpenManagerProcedurePropsMemoTab
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenManagerProcedureProps", "MemoTab", String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenSubsidiaryForm() As String Implements IPreviewDataExternal.OpenSubsidiaryForm
+        Public Function OpenSubsidiaryForm() As String Implements IManagerReportPreviewExternal.OpenSubsidiaryForm
             Dim callbackId = Guid.NewGuid()
             Try
                 Dim args = New BwFormArgs(callbackId, "OpenSubsidiaryForm", String.Empty, String.Empty)
@@ -1291,68 +1291,68 @@ Namespace ManagerProcedureForms
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenDebtorWorkersProps() As String Implements IPreviewDataExternal.OpenDebtorWorkersProps
+        Public Function OpenDebtorWorkersProps() As String Implements IManagerReportPreviewExternal.OpenDebtorWorkersProps
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenDebtorWorkersProps", String.Empty, String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenDebtorBankCards() As String Implements IPreviewDataExternal.OpenDebtorBankCards
+        Public Function OpenDebtorBankCards() As String Implements IManagerReportPreviewExternal.OpenDebtorBankCards
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenDebtorBankCards", String.Empty, String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenDateReport() As String Implements IPreviewDataExternal.OpenDateReport
+        Public Function OpenDateReport() As String Implements IManagerReportPreviewExternal.OpenDateReport
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenDateReport", String.Empty, String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenManagerReportAttachedDocsForm() As String Implements IPreviewDataExternal.OpenManagerReportAttachedDocsForm
+        Public Function OpenManagerReportAttachedDocsForm() As String Implements IManagerReportPreviewExternal.OpenManagerReportAttachedDocsForm
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenManagerReportAttachedDocsForm", String.Empty, String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenFormRestructuringPlanInfo() As String Implements IPreviewDataExternal.OpenFormRestructuringPlanInfo
+        Public Function OpenFormRestructuringPlanInfo() As String Implements IManagerReportPreviewExternal.OpenFormRestructuringPlanInfo
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenFormRestructuringPlanInfo", String.Empty, String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor() As String Implements IPreviewDataExternal.OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor
+        Public Function OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor() As String Implements IManagerReportPreviewExternal.OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor
             ' Always throws. The message states which preview form serves this call.
             Throw New Exception("Данная форма открывается только на форме первью отчёта АУ для ЮЛ")
         End Function
 
-        Public Function OpenFormInfoAboutFADebtorPhysical() As String Implements IPreviewDataExternal.OpenFormInfoAboutFADebtorPhysical
+        Public Function OpenFormInfoAboutFADebtorPhysical() As String Implements IManagerReportPreviewExternal.OpenFormInfoAboutFADebtorPhysical
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenFormInfoAboutFADebtorPhysical", String.Empty, String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenDebtorProps() As String Implements IPreviewDataExternal.OpenDebtorProps
+        Public Function OpenDebtorProps() As String Implements IManagerReportPreviewExternal.OpenDebtorProps
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenDebtorProps", String.Empty, String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenDebtorPropsAccountsTab() As String Implements IPreviewDataExternal.OpenDebtorPropsAccountsTab
+        Public Function OpenDebtorPropsAccountsTab() As String Implements IManagerReportPreviewExternal.OpenDebtorPropsAccountsTab
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenDebtorPropsAccountsTab", String.Empty, String.Empty)
             RunFormCommand(args)
             Return callbackId.ToString()
         End Function
 
-        Public Function OpenDebtorPropsPhysicalTab() As String Implements IPreviewDataExternal.OpenDebtorPropsPhysicalTab
+        Public Function OpenDebtorPropsPhysicalTab() As String Implements IManagerReportPreviewExternal.OpenDebtorPropsPhysicalTab
             Dim callbackId = Guid.NewGuid()
             Dim args = New BwFormArgs(callbackId, "OpenDebtorPropsPhysicalTab", String.Empty, String.Empty)
             RunFormCommand(args)
@@ -1363,49 +1363,49 @@ Namespace ManagerProcedureForms
 
 #Region "Переход к разделам главной формы"
 
-        Public Sub OpenAccountingSummarySection() Implements IPreviewDataExternal.OpenAccountingSummarySection
+        Public Sub OpenAccountingSummarySection() Implements IManagerReportPreviewExternal.OpenAccountingSummarySection
             ' The page asks for a main window section by closing this dialog with OK. The caller
             ' reads _requestedSection after the dialog returns.
             _requestedSection = "OpenAccountingSummarySection"
             Me.DialogResult = DialogResult.OK
         End Sub
 
-        Public Sub OpenCreditorRegistrySection() Implements IPreviewDataExternal.OpenCreditorRegistrySection
+        Public Sub OpenCreditorRegistrySection() Implements IManagerReportPreviewExternal.OpenCreditorRegistrySection
             _requestedSection = "OpenCreditorRegistrySection"
             Me.DialogResult = DialogResult.OK
         End Sub
 
-        Public Sub OpenBankruptEstateSection() Implements IPreviewDataExternal.OpenBankruptEstateSection
+        Public Sub OpenBankruptEstateSection() Implements IManagerReportPreviewExternal.OpenBankruptEstateSection
             _requestedSection = "OpenBankruptEstateSection"
             Me.DialogResult = DialogResult.OK
         End Sub
 
-        Public Sub OpenBankruptEstatePersonalSection() Implements IPreviewDataExternal.OpenBankruptEstatePersonalSection
+        Public Sub OpenBankruptEstatePersonalSection() Implements IManagerReportPreviewExternal.OpenBankruptEstatePersonalSection
             _requestedSection = "OpenBankruptEstatePersonalSection"
             Me.DialogResult = DialogResult.OK
         End Sub
 
-        Public Sub OpenCurrentClaimsSection() Implements IPreviewDataExternal.OpenCurrentClaimsSection
+        Public Sub OpenCurrentClaimsSection() Implements IManagerReportPreviewExternal.OpenCurrentClaimsSection
             _requestedSection = "OpenCurrentClaimsSection"
             Me.DialogResult = DialogResult.OK
         End Sub
 
-        Public Sub OpenCreditorMeetingSection() Implements IPreviewDataExternal.OpenCreditorMeetingSection
+        Public Sub OpenCreditorMeetingSection() Implements IManagerReportPreviewExternal.OpenCreditorMeetingSection
             _requestedSection = "OpenCreditorMeetingSection"
             Me.DialogResult = DialogResult.OK
         End Sub
 
-        Public Sub OpenDebtorDebtsSection() Implements IPreviewDataExternal.OpenDebtorDebtsSection
+        Public Sub OpenDebtorDebtsSection() Implements IManagerReportPreviewExternal.OpenDebtorDebtsSection
             _requestedSection = "OpenDebtorDebtsSection"
             Me.DialogResult = DialogResult.OK
         End Sub
 
-        Public Sub OpenActionsSection() Implements IPreviewDataExternal.OpenActionsSection
+        Public Sub OpenActionsSection() Implements IManagerReportPreviewExternal.OpenActionsSection
             _requestedSection = "OpenActionsSection"
             Me.DialogResult = DialogResult.OK
         End Sub
 
-        Public Sub OpenMailsSection() Implements IPreviewDataExternal.OpenMailsSection
+        Public Sub OpenMailsSection() Implements IManagerReportPreviewExternal.OpenMailsSection
             _requestedSection = "OpenMailsSection"
             Me.DialogResult = DialogResult.OK
         End Sub
@@ -1494,7 +1494,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Действия на нажатие кнопки в окне выбора адресата
         ''' </summary>
-        Public Sub OnClickSelectDocumentRecipient() Implements IPreviewDataExternal.OnClickSelectDocumentRecipient
+        Public Sub OnClickSelectDocumentRecipient() Implements IManagerReportPreviewExternal.OnClickSelectDocumentRecipient
             DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SelectAdresseForStoringDebtorNotification_A, Nothing)
         End Sub
 
@@ -1520,7 +1520,7 @@ Namespace ManagerProcedureForms
             End If
         End Sub
 
-        Public Sub AlertInfo(text As String) Implements IPreviewDataExternal.AlertInfo
+        Public Sub AlertInfo(text As String) Implements IManagerReportPreviewExternal.AlertInfo
             ' The notice is shown from a pool thread, so the page's call returns without waiting
             ' for it.
             Task.Run(
@@ -1657,7 +1657,7 @@ Namespace ManagerProcedureForms
             Return htmlAddLine
         End Function
 
-        Public Function OpenSuggestionVUForm() As String Implements IPreviewDataExternal.OpenSuggestionVUForm
+        Public Function OpenSuggestionVUForm() As String Implements IManagerReportPreviewExternal.OpenSuggestionVUForm
             Throw New NotSupportedException()
         End Function
 
@@ -1666,7 +1666,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         ''' <param name="reportId">идентификатор процедуры</param>
         ''' <param name="fileStorage">Папка файлового хранилища</param>
-        Public Sub OpenReportFolder(reportId As String, fileStorage As String) Implements IPreviewDataExternal.OpenReportFolder
+        Public Sub OpenReportFolder(reportId As String, fileStorage As String) Implements IManagerReportPreviewExternal.OpenReportFolder
             Dim tmp_ManProcId As Guid
 
             ' A report id that is not a GUID is rejected before the controller is called.
@@ -1680,7 +1680,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Проверяет, существует ли путь к отчёту из БД в папке отчёта в файловом хранилище АУ
         ''' </summary>
-        Public Function IsReportDocExist(reportJsonString As String) As String Implements IPreviewDataExternal.IsReportDocExist
+        Public Function IsReportDocExist(reportJsonString As String) As String Implements IManagerReportPreviewExternal.IsReportDocExist
             Dim report As OBVEVO.Domain.MassReport.Report = JsonConvert.DeserializeObject(Of OBVEVO.Domain.MassReport.Report)(reportJsonString)
             ' Answers a JSON true or false for whether the report file is at its expected place in
             ' the storage.
@@ -1911,7 +1911,7 @@ Namespace ManagerProcedureForms
 
 #End Region
 
-        Public Function PrintReport(html As String, saveToDefault As Boolean, storageName As String, openAfterCreate As Boolean, Optional reportPath As String = Nothing) As String Implements IPreviewDataExternal.PrintReport
+        Public Function PrintReport(html As String, saveToDefault As Boolean, storageName As String, openAfterCreate As Boolean, Optional reportPath As String = Nothing) As String Implements IManagerReportPreviewExternal.PrintReport
             Dim preferredCreationPath As AMAFileStorage
             ' The name is matched case-insensitively. If it does not match, the enum's zero value
             ' is used.
@@ -1923,11 +1923,11 @@ Namespace ManagerProcedureForms
             Return RunAction(Sub() PrintPdfReport(html, saveToDefault, pdfSavePath, openFolderAfterCreate, reportPath))
         End Function
 
-        Public Function EditReport(reportId As String, saveToDefault As Boolean, Optional reportPath As String = Nothing) As String Implements IPreviewDataExternal.EditReport
+        Public Function EditReport(reportId As String, saveToDefault As Boolean, Optional reportPath As String = Nothing) As String Implements IManagerReportPreviewExternal.EditReport
             Return RunAction(Sub() EditReportDocument(reportId, saveToDefault, reportPath))
         End Function
 
-        Public Function GetDefaultSelectedRecipients() As String Implements IPreviewDataExternal.GetDefaultSelectedRecipients
+        Public Function GetDefaultSelectedRecipients() As String Implements IManagerReportPreviewExternal.GetDefaultSelectedRecipients
             Return RunFunc(
                 Function()
                     Dim recipients As New List(Of DefaultRecipientsModel)
@@ -2288,15 +2288,15 @@ Namespace ManagerProcedureForms
 
 #End Region
 
-        Public Function GetContentModel() As String Implements IPreviewDataExternal.GetContentModel
+        Public Function GetContentModel() As String Implements IManagerReportPreviewExternal.GetContentModel
             Return _recipientsBuilder.GetRecipientsJson()
         End Function
 
-        Public Function GetSearchOptions() As String Implements IPreviewDataExternal.GetSearchOptions
+        Public Function GetSearchOptions() As String Implements IManagerReportPreviewExternal.GetSearchOptions
             Return _recipientsBuilder.GetSearchSettingsJson()
         End Function
 
-        Public Function AddMailOut(senders As String, Optional preSelectedNumber As String = Nothing) As Boolean Implements IPreviewDataExternal.AddMailOut
+        Public Function AddMailOut(senders As String, Optional preSelectedNumber As String = Nothing) As Boolean Implements IManagerReportPreviewExternal.AddMailOut
             Dim managerProcedureData = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
             ' The page sends the chosen recipients as a JSON array. An empty array gives zero
             ' records and no prompt.
@@ -2348,15 +2348,15 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Запрос номера новой записи реестра исходящей корреспонденции
         ''' </summary>
-        Public Function GetMailOutNumber() As String Implements IPreviewDataExternal.GetMailOutNumber
+        Public Function GetMailOutNumber() As String Implements IManagerReportPreviewExternal.GetMailOutNumber
             Return MailOutBO.GetNextMailNumber(_manProcId, Nothing)
         End Function
 
-        Public Function GetKO(email As String) As String Implements IPreviewDataExternal.GetKO
+        Public Function GetKO(email As String) As String Implements IManagerReportPreviewExternal.GetKO
             Return _regulationContacts.GetRegulationContactFromMimelio(email)
         End Function
 
-        Public Function OpenContactProps(contactId As String) As String Implements IPreviewDataExternal.OpenContactProps
+        Public Function OpenContactProps(contactId As String) As String Implements IManagerReportPreviewExternal.OpenContactProps
             Return RunFunc(
                 Function() As String
                     Dim associationId As Guid = Util.ParseGuid(contactId)
@@ -2388,7 +2388,7 @@ Namespace ManagerProcedureForms
                 End Function)
         End Function
 
-        Public Function OpenContactForm() As String Implements IPreviewDataExternal.OpenContactForm
+        Public Function OpenContactForm() As String Implements IManagerReportPreviewExternal.OpenContactForm
             Return RunFunc(
                 Function() As String
                     Dim lookupForm = New FormLookup(New LookupSettings("Все контрагенты", New LookupFilter() {LFilters.Contacts}))
