@@ -107,12 +107,12 @@ Namespace BackgroundTasks
             End Get
         End Property
 
-        Protected Overrides ReadOnly Property CurrentState() As ViewState
+        Protected Overrides ReadOnly Property CurrentState() As GridViewState
             Get
                 Return New SchedulerState(Me)
             End Get
         End Property
-        Public Overrides ReadOnly Property ContentViewState() As ViewState
+        Public Overrides ReadOnly Property ContentViewState() As GridViewState
             Get
                 Return CType(State, SchedulerState)
             End Get

@@ -55,7 +55,7 @@ Namespace ManagerProcedureForms
             End Get
         End Property
 
-        Protected Overrides ReadOnly Property CurrentState() As AmaGridBase
+        Protected Overrides ReadOnly Property CurrentState() As GridViewState
             Get
                 ' Returns a new model on every call, so no two callers get the same instance
                 ' through this property.
@@ -63,7 +63,7 @@ Namespace ManagerProcedureForms
             End Get
         End Property
 
-        Public Overrides ReadOnly Property ContentViewState() As AmaGridBase
+        Public Overrides ReadOnly Property ContentViewState() As GridViewState
             Get
                 Return Me.ContentViewState2
             End Get
@@ -234,7 +234,7 @@ Namespace ManagerProcedureForms
     End Class
 
     Public Class AccountingAllController
-        Inherits AccountingControllerBase
+        Inherits AccountingController
 #Region "Fields"
 
         ''' <summary>

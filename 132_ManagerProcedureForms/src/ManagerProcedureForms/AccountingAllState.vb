@@ -82,7 +82,7 @@ Namespace ManagerProcedureForms
     End Class
 
     Public Class AccountingModelBase
-        Inherits AmaGridBase
+        Inherits GridViewState
         ''' <summary>
         ''' Shared by every model, so the chosen account is the same for all instances. It stays
         ''' Guid.Empty until set.

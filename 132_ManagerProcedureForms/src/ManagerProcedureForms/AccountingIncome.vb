@@ -21,13 +21,13 @@ Public Class AccountingIncomeGrid
     ''' <summary>
     ''' Builds a new view state on every read; nothing is cached here.
     ''' </summary>
-    Protected Overrides ReadOnly Property CurrentState As ViewState
+    Protected Overrides ReadOnly Property CurrentState As GridViewState
         Get
             Return New AccountingIncomeViewState(Me)
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ContentViewState As ViewState
+    Public Overrides ReadOnly Property ContentViewState As GridViewState
         Get
             Return CType(Me.State, AccountingIncomeViewState)
         End Get
@@ -191,7 +191,7 @@ Public Class AttachmentCellViewer
 End Class
 
 Public Class AccountingIncomeController
-    Inherits AccountingControllerBase
+    Inherits AccountingController
 
     ''' <summary>
     ''' Shared across the process. Every constructor call overwrites it, so the last controller

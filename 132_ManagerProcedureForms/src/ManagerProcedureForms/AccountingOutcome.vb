@@ -15,13 +15,13 @@ Public Class AccountingOutcomeGrid
         End Get
     End Property
 
-    Protected Overrides ReadOnly Property CurrentState As ViewState
+    Protected Overrides ReadOnly Property CurrentState As GridViewState
         Get
             Return New AccountingOutcomeViewState(Me)
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ContentViewState As ViewState
+    Public Overrides ReadOnly Property ContentViewState As GridViewState
         Get
             Return CType(Me.State, AccountingOutcomeViewState)
         End Get
@@ -178,7 +178,7 @@ Public Class OutcomeAttachmentCellViewer
     End Function
 End Class
 Public Class AccountingOutcomeController
-    Inherits AccountingControllerBase
+    Inherits AccountingController
 
     ''' <summary>
     ''' This field is separate from the income controller's. The last expense controller constructed

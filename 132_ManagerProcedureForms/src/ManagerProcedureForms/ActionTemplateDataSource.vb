@@ -9,7 +9,7 @@ Namespace ManagerProcedureForms
     ''' until ClearDataSource runs.
     ''' </summary>
     Public Class ActionTemplateDataSource
-        Inherits ViewState
+        Inherits GridViewState
 
         Private dataSet As ActionDS
 

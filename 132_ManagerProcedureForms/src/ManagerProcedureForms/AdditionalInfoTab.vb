@@ -36,7 +36,7 @@ Public Class AdditionalInfoTab
         ParentMpForm = parentForm
     End Sub
 
-    Public Function GetTabName() As String Implements IManagerProcedurePropsTab.GetTabName
+    Public Function GetTabName() As String Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).GetTabName
         Return "additional"
     End Function
 
@@ -45,7 +45,7 @@ Public Class AdditionalInfoTab
     ''' always gets parseable JSON. The holder and land registry office lookups have their own Try
     ''' blocks, so if one of them fails, only its own fields stay at their defaults.
     ''' </summary>
-    Public Function GetContentForTab() As String Implements IManagerProcedurePropsTab(Of ManProcAdditionalTab).GetContentForTab
+    Public Function GetContentForTab() As String Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).GetContentForTab
         Try
             ' Always False here, so IsDebug is never set on this path.
             Dim isDeb As Boolean = False
@@ -133,7 +133,7 @@ Public Class AdditionalInfoTab
         Return "{}"
     End Function
 
-    Public Function OpenCreditorRegistryHolderLookup() As String Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).OpenCreditorRegistryHolderLookup
+    Public Function OpenCreditorRegistryHolderLookup() As String Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).OpenCreditorRegistryHolderLookup
         ' The same id is passed in the form arguments and returned. It is the only thing tying
         ' this call to the form it opened.
         Dim bwFormId As Guid = Guid.NewGuid()
@@ -144,7 +144,7 @@ Public Class AdditionalInfoTab
         Return bwFormId.ToString()
     End Function
 
-    Public Function FindRosReestr(ByVal name As String) As String Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).FindRosreestr
+    Public Function FindRosReestr(ByVal name As String) As String Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).FindRosreestr
         Dim contactDS = ContactBO.FindContactByNameAndNotPerson(name, 5)
         Dim contactList As New List(Of Object)
         For Each contact As ContactDS.ContactRow In contactDS.Contact
@@ -154,23 +154,23 @@ Public Class AdditionalInfoTab
         Return Newtonsoft.Json.JsonConvert.SerializeObject(contactList)
     End Function
 
-    Public Sub DeleteProcedure() Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).DeleteProcedure
+    Public Sub DeleteProcedure() Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).DeleteProcedure
         Parent.DeleteProcedure()
     End Sub
 
-    Public Sub RecreateActions() Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).RecreateActions
+    Public Sub RecreateActions() Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).RecreateActions
         Parent.ReCreateActions()
     End Sub
 
-    Public Sub TabReady() Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).TabReady
+    Public Sub TabReady() Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).TabReady
         Parent.SetTabReady(GetTabName())
     End Sub
 
-    Public Sub OpenNumberingInstructions() Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).OpenNumberingInstructions
+    Public Sub OpenNumberingInstructions() Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).OpenNumberingInstructions
         Process.Start("https://help.example/ama.php?id=9")
     End Sub
 
-    Public Function OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor() As String Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor
+    Public Function OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor() As String Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor
         Dim debtorInfoConditionModel As InfoAboutTheAnalysisOfTheFinancialStatusOfDebtorModel
         debtorInfoConditionModel = InfoAboutTheFAConditionController.GetInfoByManProcOrDefault(ManProc.manproc_id)
         RegisterParenIdController.GetRegisterId(ManProc.procedure_id)
@@ -189,7 +189,7 @@ Public Class AdditionalInfoTab
     ''' When nothing is stored, editing starts from a new record with TransferInFavorOfAU set to
     ''' True.
     ''' </summary>
-    Public Function OpenInfoAboutDeposit() As String Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).OpenInfoAboutDeposit
+    Public Function OpenInfoAboutDeposit() As String Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).OpenInfoAboutDeposit
         Dim depositInfo As New InfoAboutDeposit
         If Not String.IsNullOrEmpty(ManProc.info_about_deposit) Then
             depositInfo = JsonConvert.DeserializeObject(Of InfoAboutDeposit)(ManProc.info_about_deposit)
@@ -212,7 +212,7 @@ Public Class AdditionalInfoTab
         End If
     End Function
 
-    Public Sub OpenFormFormationRegisterOfCreditorsClaims() Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).OpenFormFormationRegisterOfCreditorsClaims
+    Public Sub OpenFormFormationRegisterOfCreditorsClaims() Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).OpenFormFormationRegisterOfCreditorsClaims
         Dim f As New RegistryReportForm(ManProc.manproc_id, ManProc.registry_report_data, ManProc.p_shortname, ManProc)
         ' The report content is written back only on OK. Cancelling keeps the previous data.
         If f.ShowDialog = DialogResult.OK Then
@@ -220,7 +220,7 @@ Public Class AdditionalInfoTab
         End If
     End Sub
 
-    Public Function GetMimelioOptions() As String Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).GetMimelioOptions
+    Public Function GetMimelioOptions() As String Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).GetMimelioOptions
         Dim token As String = String.Empty
         Dim available As Boolean = True
         Try
@@ -240,15 +240,15 @@ Public Class AdditionalInfoTab
         Return JsonConvert.SerializeObject(searchSettings)
     End Function
 
-    Public Sub PrepareDataForPreview() Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).PrepareDataForPreview
+    Public Sub PrepareDataForPreview() Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).PrepareDataForPreview
         Hashing.ManagerReportExporter.ExportReport(ManProc, True)
     End Sub
 
-    Public Sub PrepareDataForPreviewNew() Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).PrepareDataForPreviewNew
+    Public Sub PrepareDataForPreviewNew() Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).PrepareDataForPreviewNew
         Hashing.ManagerReportExporter.ExportPersonalReport(ManProc, True)
     End Sub
 
-    Public Function OpenOwnerInfoForm(ByVal ownerInfoJson As String) As String Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).OpenOwnerInfoForm
+    Public Function OpenOwnerInfoForm(ByVal ownerInfoJson As String) As String Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).OpenOwnerInfoForm
         Dim previousOwnerInfo As OBVEVO.Domain.Procedures.RegistryOwner = Nothing
         If Not String.IsNullOrEmpty(ownerInfoJson) Then
             previousOwnerInfo = JsonConvert.DeserializeObject(Of OBVEVO.Domain.Procedures.RegistryOwner)(ownerInfoJson)
@@ -267,7 +267,7 @@ Public Class AdditionalInfoTab
         End If
     End Function
 
-    Public Function ShowOwnerInfoWillClear(ByVal holderName As String) As Boolean Implements IManagerProcedurePropsAdditionalTab(Of ManProcAdditionalTab).ShowOwnerInfoWillClear
+    Public Function ShowOwnerInfoWillClear(ByVal holderName As String) As Boolean Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).ShowOwnerInfoWillClear
         ' When the user has suppressed this warning, the change is confirmed without asking.
         If Not Settings.Instance.DoNotShowOwnerInfoWillClear Then
             Dim chb = New FormMessageWithCheckBox($"Вы уверены, что хотите сменить реестродержателя?{vbNewLine}{vbNewLine}Сведения о реестродержателе {holderName} будут удалены.", Nothing, MessageBoxIcon.Asterisk, MessageBoxButtons.OKCancel, 450)

@@ -5,7 +5,7 @@ Imports OBVEVO.UIBase
 Imports Xceed.Grid
 Namespace ManagerProcedureForms
 Public Class AnalyticsQueryGrid
-        Inherits AmaGridBase
+        Inherits GridViewState
 
         Public Sub New(ByVal assport As UIBase.IView)
             MyBase.New(assport)

@@ -92,11 +92,11 @@ Public Class AttachedFilesTab
         End If
     End Sub
 
-    Public Function GetTabName() As String Implements IManagerProcedurePropsTab.GetTabName
+    Public Function GetTabName() As String Implements IManagerProcedurePropsAttachedFileTabExternal.GetTabName
         Return "attachedFile"
     End Function
 
-    Public Sub TabReady() Implements IManagerProcedurePropsAttachedFileTab.TabReady
+    Public Sub TabReady() Implements IManagerProcedurePropsAttachedFileTabExternal.TabReady
         Parent.SetTabReady(GetTabName())
     End Sub
 
@@ -104,7 +104,7 @@ Public Class AttachedFilesTab
     ''' Lists file names only, without subfolders. Returns an empty list if the folder is absent and
     ''' "[]" on error.
     ''' </summary>
-    Public Function GetContentForTab() As String Implements IManagerProcedurePropsTab(Of List(Of String)).GetContentForTab
+    Public Function GetContentForTab() As String Implements IManagerProcedurePropsAttachedFileTabExternal.GetContentForTab
         Try
             Dim attachedFilesList As New List(Of String)
             Dim di As New IO.DirectoryInfo(GetAttacedFilesPath)
@@ -119,7 +119,7 @@ Public Class AttachedFilesTab
         Return "[]"
     End Function
 
-    Public Sub ViewSelectedFile(ByVal fileName As String) Implements IManagerProcedurePropsAttachedFileTab.ViewSelectedFile
+    Public Sub ViewSelectedFile(ByVal fileName As String) Implements IManagerProcedurePropsAttachedFileTabExternal.ViewSelectedFile
         Dim formParent = GetParentForm
         If Not String.IsNullOrEmpty(fileName) Then
             ' Only one preview control is in the tab at a time; child index 0 brings it to the
@@ -155,7 +155,7 @@ Public Class AttachedFilesTab
         End If
     End Sub
 
-    Public Function AddAttachedFile() As String Implements IManagerProcedurePropsAttachedFileTab.AddAttachedFile
+    Public Function AddAttachedFile() As String Implements IManagerProcedurePropsAttachedFileTabExternal.AddAttachedFile
         ' Cancelling returns "[]". Names are taken from lf.FileName after Save. Statistics are
         ' sent only when files were chosen.
         Dim attachedFiles As New List(Of String)
@@ -173,7 +173,7 @@ Public Class AttachedFilesTab
         Return Newtonsoft.Json.JsonConvert.SerializeObject(attachedFiles)
     End Function
 
-    Public Function RemoveAttachedFile(ByVal fileName As String) As Boolean Implements IManagerProcedurePropsAttachedFileTab.RemoveAttachedFile
+    Public Function RemoveAttachedFile(ByVal fileName As String) As Boolean Implements IManagerProcedurePropsAttachedFileTabExternal.RemoveAttachedFile
         Try
             ' The analytics event is sent even if the user declines. The return value tells the
             ' page whether deletion was confirmed.
@@ -189,7 +189,7 @@ Public Class AttachedFilesTab
         Return False
     End Function
 
-    Public Sub OpenAttachedFileFolder() Implements IManagerProcedurePropsAttachedFileTab.OpenAttachedFileFolder
+    Public Sub OpenAttachedFileFolder() Implements IManagerProcedurePropsAttachedFileTabExternal.OpenAttachedFileFolder
         Dim di As New IO.DirectoryInfo(GetAttacedFilesPath)
         ' The folder is created first, so opening it never points at a missing path.
         If Not di.Exists Then
@@ -198,7 +198,7 @@ Public Class AttachedFilesTab
         Process.Start(GetAttacedFilesPath)
     End Sub
 
-    Public Sub PrintAttachedFile(ByVal fileName As String) Implements IManagerProcedurePropsAttachedFileTab.PrintAttachedFile
+    Public Sub PrintAttachedFile(ByVal fileName As String) Implements IManagerProcedurePropsAttachedFileTabExternal.PrintAttachedFile
         If Not String.IsNullOrEmpty(fileName) Then
             Try
                 ' Kept in a field because the extension predicate and the PrintPage handler both
@@ -237,7 +237,7 @@ Public Class AttachedFilesTab
     ''' <summary>
     ''' Detaches both preview controls; neither is disposed.
     ''' </summary>
-    Public Sub ClearPreview() Implements IManagerProcedurePropsAttachedFileTab.ClearPreview
+    Public Sub ClearPreview() Implements IManagerProcedurePropsAttachedFileTabExternal.ClearPreview
         GetParentForm.tabAttacedFiles.Controls.Remove(GetParentForm.photoPreview)
         GetParentForm.tabAttacedFiles.Controls.Remove(GetParentForm.previewHandlerHost)
     End Sub

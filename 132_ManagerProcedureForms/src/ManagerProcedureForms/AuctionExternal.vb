@@ -71,13 +71,13 @@ Namespace ManagerProcedureForms
             End Get
         End Property
 
-        Protected Overrides ReadOnly Property CurrentState As ViewState
+        Protected Overrides ReadOnly Property CurrentState As GridViewState
             Get
                 Return New AuctionViewState(Me)
             End Get
         End Property
 
-        Public Overrides ReadOnly Property ContentViewState As ViewState
+        Public Overrides ReadOnly Property ContentViewState As GridViewState
             Get
                 Return CType(State, AuctionViewState)
             End Get

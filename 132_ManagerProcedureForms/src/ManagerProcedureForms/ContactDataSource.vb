@@ -9,7 +9,7 @@ Namespace ManagerProcedureForms
     ''' Grid data source for contacts. Rows are loaded lazily under the first active filter, then
     ''' filled with linked debtor names when the grid shows any debtor column.
     ''' </summary>
-    Public Class ContactDataSource : Inherits ViewState
+    Public Class ContactDataSource : Inherits GridViewState
 
 
         Private ReadOnly pIsManagerProcedureListDataTable As Boolean

@@ -140,13 +140,13 @@ Public Class CreditorClaimView
     ''' <summary>
     ''' A new state object is created on every read.
     ''' </summary>
-    Protected Overrides ReadOnly Property CurrentState As ViewState
+    Protected Overrides ReadOnly Property CurrentState As GridViewState
         Get
             Return New CreditorClaimViewState(Me)
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ContentViewState As ViewState
+    Public Overrides ReadOnly Property ContentViewState As GridViewState
         Get
             Return CType(Me.State, CreditorClaimViewState)
         End Get

@@ -8,7 +8,7 @@ Namespace ManagerProcedureForms
 ''' use whatever the most recent read returned.
 ''' </summary>
 Public Class CreditorClaimViewState
-    Inherits ViewState
+    Inherits GridViewState
     Public Sub New(pView As OBVEVO.UIBase.IView)
         MyBase.New(pView)
     End Sub

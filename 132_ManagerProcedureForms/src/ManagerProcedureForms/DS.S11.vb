@@ -11,7 +11,7 @@ Imports GARTARO.CreditorRegistry.Controllers
 
 Namespace ManagerProcedureForms
     Public Class RegistryQueueBase
-        Inherits AmaGridBase
+        Inherits GridViewState
 
         Public Sub New(view As OBVEVO.UIBase.IView)
             MyBase.New(view)

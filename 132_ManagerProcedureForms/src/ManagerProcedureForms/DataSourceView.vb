@@ -3,7 +3,7 @@ Imports OBVEVO.UIBase
 
 Namespace ManagerProcedureForms
 Public Class DataSourceView
-    Inherits ViewState
+    Inherits GridViewState
 
     Protected Sub New(ByVal view As IView)
         MyBase.New(view)

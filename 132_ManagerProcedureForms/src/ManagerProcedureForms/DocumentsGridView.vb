@@ -31,13 +31,13 @@ Namespace ManagerProcedureForms
             End Set
         End Property
 
-        Protected Overrides ReadOnly Property CurrentState() As ViewState
+        Protected Overrides ReadOnly Property CurrentState() As GridViewState
             Get
                 Return New AddDocsState(Me)
             End Get
         End Property
 
-        Public Overrides ReadOnly Property ContentViewState() As ViewState
+        Public Overrides ReadOnly Property ContentViewState() As GridViewState
             Get
                 Return CType(State, AddDocsState)
             End Get

@@ -33,7 +33,7 @@ Partial Public MustInherit Class RegistryContentView
     ''' </summary>
     Public Overrides Property Controller As IController
         Get
-            Return AccountingControllerBase.AccountingControllerInstance
+            Return AccountingController.AccountingControllerInstance
         End Get
         Set(value As IController)
             MyBase.Controller = value

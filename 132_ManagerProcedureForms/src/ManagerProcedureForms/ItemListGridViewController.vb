@@ -48,7 +48,7 @@ Namespace ManagerProcedureForms
             End Set
         End Property
 
-        Protected Overrides ReadOnly Property CurrentState As ViewState
+        Protected Overrides ReadOnly Property CurrentState As GridViewState
             Get
                 Return New ItemListViewState(Me)
             End Get
@@ -65,7 +65,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Состояние грида и тулбара
         ''' </summary>
-        Public Overrides ReadOnly Property ContentViewState As ViewState
+        Public Overrides ReadOnly Property ContentViewState As GridViewState
             Get
                 Return State
             End Get

@@ -150,13 +150,13 @@ Namespace ManagerProcedureForms
             End Set
         End Property
 
-        Protected Overrides ReadOnly Property CurrentState() As ViewState
+        Protected Overrides ReadOnly Property CurrentState() As GridViewState
             Get
                 Return New App.Analytics.History.MailInViewState(Me)
             End Get
         End Property
 
-        Public Overrides ReadOnly Property ContentViewState() As ViewState
+        Public Overrides ReadOnly Property ContentViewState() As GridViewState
             Get
                 ' Throws InvalidCastException if State is not a MailInViewState.
                 Return CType(State, App.Analytics.History.MailInViewState)

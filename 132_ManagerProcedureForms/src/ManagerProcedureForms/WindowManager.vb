@@ -122,7 +122,7 @@ Public Class WindowManager
                 FAController.Create(_currentFolder.View)
             Case "AccountingSection"
                 'Бух. отчетность
-                AccountingControllerBase.Create(_currentFolder.View)
+                AccountingController.Create(_currentFolder.View)
             Case "AccountingSummarySection"
                 AccountingSummaryController.Create(_currentFolder.View)
             Case "AccountingAllSection"
@@ -147,7 +147,7 @@ Public Class WindowManager
                 OBVEVO.Auction2Controller.Init(_currentFolder.View)
             Case "CashOperationsSection"
                 ' Денежные операции
-                AccountingControllerBase.Create(_currentFolder.View)
+                AccountingController.Create(_currentFolder.View)
             ' This label is compared literally, including the « » quotes, so the section name must
             ' carry them exactly.
             Case "AssemblyCreditorSection", "«Перейти в раздел электронных собраний кредиторов»"

@@ -65,7 +65,7 @@ Namespace Assembly.Views
             End Get
         End Property
 
-        Protected Overrides ReadOnly Property CurrentState As ViewState
+        Protected Overrides ReadOnly Property CurrentState As GridViewState
             Get
                 ' A new provider is built on every read, so each read reflects the current state
                 ' rather than a cached copy.
@@ -73,7 +73,7 @@ Namespace Assembly.Views
             End Get
         End Property
 
-        Public Overrides ReadOnly Property ContentViewState As ViewState
+        Public Overrides ReadOnly Property ContentViewState As GridViewState
             Get
                 Return DirectCast(State, AssemblySourceProvider)
             End Get

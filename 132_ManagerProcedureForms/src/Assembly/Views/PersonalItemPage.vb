@@ -83,14 +83,14 @@ Public Class PersonalItemPage
         End Get
     End Property
 
-    Protected Overrides ReadOnly Property CurrentState As ManagerProcedureForms.ViewState
+    Protected Overrides ReadOnly Property CurrentState As GridViewState
         Get
             ' A new state object is built on every read.
             Return (New PersonalItemViewState(Me))
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ContentViewState As ManagerProcedureForms.ViewState
+    Public Overrides ReadOnly Property ContentViewState As GridViewState
         Get
             Return CType(State, PersonalItemViewState)
         End Get

@@ -1,0 +1,17 @@
+Imports OBVEVO.Data
+
+Namespace OBVEVO.WebForms.Interfaces
+
+    ''' <summary>
+    ''' The procedure card as its property pages see it (ManagerProcedureForm implements it in both
+    ''' trees): the members its Implements clauses name.
+    ''' </summary>
+    Public Interface IManagerProcedurePropsExternal
+        ReadOnly Property ManProcId As Guid
+        ReadOnly Property ProcedureId As Guid
+        ReadOnly Property ManagerProcedurePropsRow As ManagerProcedureDS.ManagerProcedureRow
+        Sub OpenKadArbitr(caseNumber As String)
+        Sub SetTabReady(tabName As String)
+    End Interface
+
+End Namespace
