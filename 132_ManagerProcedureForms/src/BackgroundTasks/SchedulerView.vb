@@ -934,7 +934,7 @@ Namespace BackgroundTasks
         ''' <summary>
         ''' Проверка прав пользователя на редактирование задач в календарике
         ''' </summary>
-        Public Function IsOperationAvailable(ByVal operationName As String) As Boolean Implements ISchedullerExternal.IsOperationAvailable
+        Public Function IsOperationAvailable(ByVal operationName As String) As Boolean Implements IUserPermissionChecker.IsOperationAvailable
             ' Outside ProPlus every operation is allowed. In ProPlus operationName is not used,
             ' and each call checks the CommonEmployer.Create operation for the current project
             ' group.

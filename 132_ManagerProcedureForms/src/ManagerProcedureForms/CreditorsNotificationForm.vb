@@ -1138,7 +1138,7 @@ Partial Public Class CreditorsNotificationForm
         Return JsonConvert.SerializeObject(_passportController.FindSubdivisionsByQuery(query, code))
     End Function
 
-    Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPassportProps.IsEnableToEditDebtorInn
+    Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPacketCreditorsNotification.IsEnableToEditDebtorInn
 
         'Нельзя изменять ИНН должника если процедура заведена - DM-405
         If OBVEVO.Common.Common.g_IsPro AndAlso LicenseInfo2.Current.AccessLevel > 0 Then
@@ -1149,7 +1149,7 @@ Partial Public Class CreditorsNotificationForm
 
 #End Region
 
-    Public Function OpenFolderDialog(initialPath As String) As String Implements IExternalPacketCreditorsNotification.OpenFolderDialog
+    Public Function OpenFolderDialog(initialPath As String) As String Implements IPdfForm.OpenFolderDialog
         ' Returns the callback id at once; the chosen path arrives later through
         ' window.externalObj.success with the same id.
         Dim callbackId As Guid = Guid.NewGuid()
@@ -1214,15 +1214,15 @@ Partial Public Class CreditorsNotificationForm
         Return callbackId.ToString()
     End Function
 
-    Public Function ValidatePath(folderPath As String) As Boolean Implements IExternalPacketCreditorsNotification.ValidatePath
+    Public Function ValidatePath(folderPath As String) As Boolean Implements IPdfForm.ValidatePath
         Return Directory.Exists(folderPath)
     End Function
 
-    Public Sub OpenFolder(folderPath As String) Implements IExternalPacketCreditorsNotification.OpenFolder
+    Public Sub OpenFolder(folderPath As String) Implements IPdfForm.OpenFolder
         Call Process.Start(folderPath)
     End Sub
 
-    Public Function AskAndCreateDirectory(folderPath As String) As String Implements IExternalPacketCreditorsNotification.AskAndCreateDirectory
+    Public Function AskAndCreateDirectory(folderPath As String) As String Implements IPdfForm.AskAndCreateDirectory
         If Alert.OkCancel(Me, String.Format("Папки с названием {0} не существует. Создать и продолжить?", Path.GetDirectoryName(folderPath))) Then
             Try
                 Directory.CreateDirectory(folderPath)

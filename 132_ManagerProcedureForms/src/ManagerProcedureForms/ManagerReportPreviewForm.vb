@@ -1414,7 +1414,7 @@ Namespace ManagerProcedureForms
 
 #Region "Инструменты на вкладке Арбитраж"
 
-        Public Function OpenFolderDialog(auType As String) As String Implements IPreviewDataExternal.OpenFolderDialog
+        Public Function OpenFolderDialog(auType As String) As String Implements IGenerateReportInPDFExternal.OpenFolderDialog
             Return RunFunc(
                 Function()
                     Dim folderPath = String.Empty
@@ -1436,7 +1436,7 @@ Namespace ManagerProcedureForms
                 End Function)
         End Function
 
-        Public Function OpenFolder(auType As String) As String Implements IPreviewDataExternal.OpenFolder
+        Public Function OpenFolder(auType As String) As String Implements IGenerateReportInPDFExternal.OpenFolder
             Return RunFunc(
                 Function()
                     Dim filePath As String = String.Empty
@@ -1455,7 +1455,7 @@ Namespace ManagerProcedureForms
                 End Function)
         End Function
 
-        Public Function AskAndCreateDirectory(auType As String) As String Implements IPreviewDataExternal.AskAndCreateDirectory
+        Public Function AskAndCreateDirectory(auType As String) As String Implements IGenerateReportInPDFExternal.AskAndCreateDirectory
             Return RunFunc(
                 Function()
                     Dim IsCreated As Boolean
@@ -1484,7 +1484,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         ''' <param name="auType">путь до папки с файловым хранилищем</param>
         ''' <returns>Если папка существует или строка - пустая, то возвращается True, иначе False</returns>
-        Public Function ValidatePath(auType As String) As Boolean Implements IPreviewDataExternal.ValidatePath
+        Public Function ValidatePath(auType As String) As Boolean Implements IGenerateReportInPDFExternal.ValidatePath
             ' An empty path means the file storage is not set up yet and counts as valid. In
             ' Visual Basic, Nothing also equals String.Empty here.
             If auType = String.Empty Then Return True
@@ -1919,7 +1919,7 @@ Namespace ManagerProcedureForms
             Return RunAction(Sub() PrintWordReport(html, saveToDefault, preferredCreationPath, openAfterCreate, reportPath))
         End Function
 
-        Public Function PrintReportInPDF(html As String, saveToDefault As Boolean, pdfSavePath As String, openFolderAfterCreate As Boolean, Optional reportPath As String = Nothing) As String Implements IGenerateReportInPDFExternal.PrintReportInPDF
+        Public Function PrintReportInPDF(html As String, saveToDefault As Boolean, pdfSavePath As String, openFolderAfterCreate As Boolean, Optional reportPath As String = Nothing) As String Implements IManagerReportPreviewExternal.PrintReportInPDF
             Return RunAction(Sub() PrintPdfReport(html, saveToDefault, pdfSavePath, openFolderAfterCreate, reportPath))
         End Function
 

@@ -903,7 +903,7 @@ Public Class ManagerReportPreviewForm2
         Return callbackId.ToString()
     End Function
 
-    Public Function OperCreditorRegistryDataAboutTK() As String Implements IManagerReportPreviewExternal.OpenRegistryDataForm
+    Public Function OperCreditorRegistryDataAboutTK() As String Implements IManagerReportPreviewExternal.OperCreditorRegistryDataAboutTK
         Dim callbackId = Guid.NewGuid()
         Dim args As New BwFormArgs(callbackId, "OpenRegistryDataForm", String.Empty, String.Empty)
         StartFormOperation(args)
@@ -1117,7 +1117,7 @@ Public Class ManagerReportPreviewForm2
     ''' <summary>
     ''' Starts in AFMRoot when that folder exists, and returns an empty string on Cancel.
     ''' </summary>
-    Public Function OpenFolderDialog(folderPath As String) As String Implements IManagerReportPreviewExternal.OpenFolderDialog
+    Public Function OpenFolderDialog(folderPath As String) As String Implements IGenerateReportInPDFExternal.OpenFolderDialog
         Dim resultPath As String = String.Empty
 
         Dim folderBrowserDialog As New FolderBrowserDialog()
@@ -1135,7 +1135,7 @@ Public Class ManagerReportPreviewForm2
     ''' <summary>
     ''' Returns the picked file path, or the given folderPath unchanged on Cancel.
     ''' </summary>
-    Public Function OpenFolder(folderPath As String) As String Implements IManagerReportPreviewExternal.OpenFolder
+    Public Function OpenFolder(folderPath As String) As String Implements IGenerateReportInPDFExternal.OpenFolder
         Dim fileDialogTitle As String
 
         Dim fileDialog = New OpenFileDialog()
@@ -1150,7 +1150,7 @@ Public Class ManagerReportPreviewForm2
         Return fileDialogTitle
     End Function
 
-    Public Function AskAndCreateDirectory(folderPath As String) As String Implements IManagerReportPreviewExternal.AskAndCreateDirectory
+    Public Function AskAndCreateDirectory(folderPath As String) As String Implements IGenerateReportInPDFExternal.AskAndCreateDirectory
         ' Returns the JSON text "true" or "false", and "true" only when the folder exists after
         ' the attempt. A failed create is shown and logged, and the result is then "false".
         If Alert.OkCancel(Nothing, $"Папки с названием {Path.GetFileName(folderPath)} не существует. Создать и продолжить?") Then
@@ -1170,7 +1170,7 @@ Public Class ManagerReportPreviewForm2
     ''' An empty path counts as valid, because the PDF export then falls back to the procedure's
     ''' report folder.
     ''' </summary>
-    Public Function ValidatePath(folderPath As String) As Boolean Implements IManagerReportPreviewExternal.ValidatePath
+    Public Function ValidatePath(folderPath As String) As Boolean Implements IGenerateReportInPDFExternal.ValidatePath
         If folderPath = String.Empty Then Return True
         Return Directory.Exists(folderPath)
     End Function

@@ -1389,7 +1389,7 @@ Namespace ManagerProcedureForms
             Return onlypath
         End Function
 
-        Public Sub OpenRequrestWord(_bankCardNums As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.OpenRequestWord
+        Public Sub OpenRequrestWord(_bankCardNums As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.OpenRequrestWord
             worker = New BackgroundWorker()
             worker.WorkerSupportsCancellation = True
             AddHandler worker.DoWork, AddressOf BuildWordDocumentAsync

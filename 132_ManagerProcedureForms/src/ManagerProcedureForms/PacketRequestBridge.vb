@@ -178,12 +178,12 @@ Public Class PacketRequestBridge
         End Get
     End Property
 
-    Public Sub SaveSettings(packetRequestSettings As PacketRequestSettings) Implements IPacketRequestBridge.SavePacketRequestSettings
+    Public Sub SaveSettings(packetRequestSettings As PacketRequestSettings) Implements IPacketRequestBridge.SaveSettings
         OBVEVO.Common.Settings.Instance.UnionPacketRequestSettings = packetRequestSettings
     End Sub
 
 
-    Public Function GetSettings() As PacketRequestSettings Implements IPacketRequestBridge.GetPacketRequestSettings
+    Public Function GetSettings() As PacketRequestSettings Implements IPacketRequestBridge.GetSettings
         Return OBVEVO.Common.Settings.Instance.UnionPacketRequestSettings
     End Function
 
@@ -249,7 +249,7 @@ Public Class PacketRequestBridge
     ''' <param name="files">Список файлов для подписи</param>
     ''' <param name="serialNumber">Номер сертификата, чтобы по нему подписать</param>
     ''' <param name="progress">Делегат для вывода сообщений по реализации</param>
-    Public Sub CreateDocsSign(files As IEnumerable(Of String), serialNumber As String, Optional progress As Action(Of String) = Nothing) Implements IPacketRequestBridge.SignDocs
+    Public Sub CreateDocsSign(files As IEnumerable(Of String), serialNumber As String, Optional progress As Action(Of String) = Nothing) Implements IPacketRequestBridge.CreateDocsSign
         ' Не создаем цифровые подписи, если выбрали создать документы "без подписи"
         If String.IsNullOrEmpty(serialNumber) OrElse serialNumber = DigitalSignatureWithoutSignature Then Exit Sub
 
@@ -1118,7 +1118,7 @@ Public Class PacketRequestBridge
     ''' <summary>
     ''' Returns Nothing for any kind other than Union or Bank.
     ''' </summary>
-    Public Function BuildNewPacketRequestExternal(kind As PacketRequestKind) As IPacketRequestExternal Implements IPacketRequestBridge.BuildPacketRequestExternal
+    Public Function BuildNewPacketRequestExternal(kind As PacketRequestKind) As IPacketRequestExternal Implements IPacketRequestBridge.BuildNewPacketRequestExternal
         Select Case kind
             Case PacketRequestKind.Union
                 Return PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, Me, Nothing, False)

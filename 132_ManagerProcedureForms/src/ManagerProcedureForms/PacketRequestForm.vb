@@ -307,7 +307,7 @@ Partial Public Class PacketRequestForm
         Close()
     End Sub
 
-    Public Sub LogDebug(sonDoc As String) Implements IGoogleAnalyticsExternal.LogDebug
+    Public Sub LogDebug(sonDoc As String) Implements IExternalPacketRequest.LogDebug
     End Sub
 
     Public Function GetViewName() As String
@@ -917,7 +917,7 @@ Partial Public Class PacketRequestForm
         _mailOutControlHelper.CreateRecipientMailOuts(objPacketRequestMailOutModel.Recipients, True, False, String.Empty, _managerProcedureListDataTable, objPacketRequestMailOutModel.MeasureReportType, Nothing, Guid.Empty)
     End Sub
 
-    Public Function GetDataFromLookup(sonDoc As String) As String Implements IRegulationContactExternal.GetDataFromLookup
+    Public Function GetDataFromLookup(sonDoc As String) As String Implements IExternalPacketRequest.GetDataFromLookup
         Dim str As String
         Try
             Dim lookupSettings As LookupSettings
@@ -949,7 +949,7 @@ Partial Public Class PacketRequestForm
         Return str
     End Function
 
-    Public Function GetDateCourtDateTime(sonDoc As String) As String Implements IRegulationContactExternal.GetDateCourtDateTime
+    Public Function GetDateCourtDateTime(sonDoc As String) As String Implements IExternalPacketRequest.GetDateCourtDateTime
         Dim str As String
         ' The argument must be a JSON object, because keys are added to it by name.
         Dim jsonArgs = JsonConvert.DeserializeObject(sonDoc)
@@ -977,7 +977,7 @@ Partial Public Class PacketRequestForm
         Return str
     End Function
 
-    Public Sub PrintEnvelopes(sonDoc As String, Optional bankCardNums As Integer = -1) Implements IRegulationContactExternal.PrintEnvelopes
+    Public Sub PrintEnvelopes(sonDoc As String, Optional bankCardNums As Integer = -1) Implements IExternalPacketRequest.PrintEnvelopes
         Try
             ' The optional argument is an AddressKind value and defaults to -1.
             Dim bankCardNumsEnum = CType(bankCardNums, AddressKind)
@@ -1086,7 +1086,7 @@ Partial Public Class PacketRequestForm
         End Try
     End Sub
 
-    Public Function Ajax(onByConfig As String) As String Implements IGoogleAnalyticsExternal.Ajax
+    Public Function Ajax(onByConfig As String) As String Implements IExternalPacketRequest.Ajax
         Return AjaxRequest(onByConfig)
     End Function
 
@@ -1658,17 +1658,17 @@ Partial Public Class PacketRequestForm
         End Try
     End Sub
 
-    Public Sub OnAttachSign() Implements IExternalPassportProps.OnAttachSign
+    Public Sub OnAttachSign() Implements IExternalPacketRequest.OnAttachSign
         Dim baseController = CType(AMABaseController.Instance, MainController)
         baseController.DoSendStatisticToDatamart(DMStatisticSections.AttachSign, Nothing)
     End Sub
 
-    Public Sub OnAddCopyOfMarriageCertificate() Implements IExternalPassportProps.OnAddCopyOfMarriageCertificate
+    Public Sub OnAddCopyOfMarriageCertificate() Implements IExternalPacketRequest.OnAddCopyOfMarriageCertificate
         Dim baseController = CType(AMABaseController.Instance, MainController)
         baseController.DoSendStatisticToDatamart(DMStatisticSections.AddCopyOfMarriageCertificate, Nothing)
     End Sub
 
-    Public Sub OpenRegulationContactInstruction() Implements IExternalPassportProps.OpenRegulationContactInstruction
+    Public Sub OpenRegulationContactInstruction() Implements IExternalPacketRequest.OpenRegulationContactInstruction
         Dim link As String = Interop.Instruction.InstructionUrlHelper.GetUrl(14)
         Try
             WinAPIWrapper.ShellExecute(link)
@@ -1679,15 +1679,15 @@ Partial Public Class PacketRequestForm
         End Try
     End Sub
 
-    Public Sub AlertInfo(sonDoc As String) Implements IExternalPassportProps.AlertInfo
+    Public Sub AlertInfo(sonDoc As String) Implements IExternalPacketRequest.AlertInfo
         Alert.Info(Me, sonDoc)
     End Sub
 
-    Public Function GetKO(tSpouseFolder As String) As String Implements IExternalPassportProps.GetKO
+    Public Function GetKO(tSpouseFolder As String) As String Implements IExternalPacketRequest.GetKO
         Return _bo.GetRegulationContactFromMimelio(tSpouseFolder)
     End Function
 
-    Public Function GetKOByType(tSpouseFolder As String, sonDoc As String) As String Implements IExternalPassportProps.GetKOByType
+    Public Function GetKOByType(tSpouseFolder As String, sonDoc As String) As String Implements IExternalPacketRequest.GetKOByType
         Return _bo.GetRegulationContactByTypeFromMimelio(tSpouseFolder, sonDoc)
     End Function
 
@@ -1699,7 +1699,7 @@ Partial Public Class PacketRequestForm
         Return JsonConvert.SerializeObject(_PassportCTRL.FindSubdivisionsByQuery(assport, sonDoc))
     End Function
 
-    Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPassportProps.IsEnableToEditDebtorInn
+    Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPacketRequest.IsEnableToEditDebtorInn
         ' Same condition under which UpdateDebtorParameters keeps the stored INN, so the page and
         ' the save stay consistent.
         If OBVEVO.Common.Common.g_IsPro AndAlso LicenseInfo2.State.NeedCheck > 0 Then

@@ -173,7 +173,7 @@ Namespace CreditorClaims
 
 #Region "ILog"
 
-        Public Function IsAMA() As Boolean Implements ILog.IsAMA
+        Public Function IsAMA() As Boolean Implements IView.IsAMA
             Return True
         End Function
 
@@ -218,19 +218,19 @@ Namespace CreditorClaims
         ''' <summary>
         ''' The licence id serves as the token passed to page script.
         ''' </summary>
-        Public Function GetToken() As String Implements IAlert.GetToken
+        Public Function GetToken() As String Implements IView.GetToken
             Return LicenseManager2.CurrentLicense.license_id
         End Function
 
-        Public Function GetSupportEmail() As String Implements IAlert.GetSupportEmail
+        Public Function GetSupportEmail() As String Implements IView.GetSupportEmail
             Return Settings.Instance.SupportEmail
         End Function
 
-        Public Function GetInfoEmail() As String Implements IAlert.GetInfoEmail
+        Public Function GetInfoEmail() As String Implements IView.GetInfoEmail
             Return Settings.Instance.InfoEmail
         End Function
 
-        Public Function GetVersion() As String Implements IAlert.GetVersion
+        Public Function GetVersion() As String Implements IView.GetVersion
             Return Settings.Instance.PRODUCT_VERSION_FULL
         End Function
     End Class

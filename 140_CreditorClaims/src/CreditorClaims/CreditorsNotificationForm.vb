@@ -1020,7 +1020,7 @@ Partial Public Class CreditorsNotificationForm
 #End Region
 
 #Region "IFolderDialog"
-    Public Function OpenFolderDialog(ByVal eEfrsbSetting As String) As String Implements IExternalPacketCreditorsNotification.OpenFolderDialog
+    Public Function OpenFolderDialog(ByVal eEfrsbSetting As String) As String Implements IPdfForm.OpenFolderDialog
 
         ' The callback id is returned at once. The chosen folder arrives later through
         ' window.externalObj.success with the same id.

@@ -1378,7 +1378,7 @@ Partial Public Class ManagerReportPreviewForm
         Return callbackId
     End Function
 
-    Public Function PrintReportInPDF(template As String, withSign As Boolean, saveFolder As String, openFolder As Boolean, Optional signFileName As String = Nothing) As String Implements IGenerateReportInPDFExternal.PrintReportInPDF
+    Public Function PrintReportInPDF(template As String, withSign As Boolean, saveFolder As String, openFolder As Boolean, Optional signFileName As String = Nothing) As String Implements IManagerReportPreviewExternal.PrintReportInPDF
         scanfilename = signFileName
         _withSign = withSign
         ' Read by ExportPdfReport on the worker, so they must be set before CallAsync.

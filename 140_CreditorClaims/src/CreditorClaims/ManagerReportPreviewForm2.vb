@@ -1172,7 +1172,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' Открытие формы сведений о ТК из Реестра кредиторов
     ''' </summary>
     ''' <returns></returns>
-    Public Function OperCreditorRegistryDataAboutTK() As String Implements IManagerReportPreviewExternal.OpenCreditorRegistryAboutTK
+    Public Function OperCreditorRegistryDataAboutTK() As String Implements IManagerReportPreviewExternal.OperCreditorRegistryDataAboutTK
         Dim callbackId As Guid = Guid.NewGuid()
         Dim formArgs = New BwFormArgs(callbackId, "OpenRegistryDataForm", String.Empty, String.Empty)
         RunFormOperation(formArgs)
@@ -1425,7 +1425,7 @@ Partial Public Class ManagerReportPreviewForm2
 
 #Region "методы работы с файлами"
 
-    Public Function OpenFolderDialog(initialPath As String) As String Implements IManagerReportPreviewExternal.OpenFolderDialog
+    Public Function OpenFolderDialog(initialPath As String) As String Implements IGenerateReportInPDFExternal.OpenFolderDialog
         Dim path = String.Empty
 
         Dim dialog As New FolderBrowserDialog
@@ -1445,7 +1445,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' Показываем диалоговое окно выбора файла для вывода отчста 
     ''' </summary>
     ''' <returns></returns>
-    Public Function OpenFolder(initialPath As String) As String Implements IManagerReportPreviewExternal.OpenFolder
+    Public Function OpenFolder(initialPath As String) As String Implements IGenerateReportInPDFExternal.OpenFolder
         Dim path As String
 
         Dim openFileDialog = New OpenFileDialog()
@@ -1460,7 +1460,7 @@ Partial Public Class ManagerReportPreviewForm2
         Return path
     End Function
 
-    Public Function AskAndCreateDirectory(directoryPath As String) As Boolean Implements IManagerReportPreviewExternal.AskAndCreateDirectory
+    Public Function AskAndCreateDirectory(directoryPath As String) As Boolean Implements IGenerateReportInPDFExternal.AskAndCreateDirectory
         Dim yesNo = Alert.OkCancel(Nothing, $"Папки с названием {Path.GetFileName(directoryPath)} не существует. Создать и продолжить?")
         If yesNo Then
             Try
@@ -1479,7 +1479,7 @@ Partial Public Class ManagerReportPreviewForm2
         Return False
     End Function
 
-    Public Function ValidatePath(directoryPath As String) As Boolean Implements IManagerReportPreviewExternal.ValidatePath
+    Public Function ValidatePath(directoryPath As String) As Boolean Implements IGenerateReportInPDFExternal.ValidatePath
         'Если путь пустой или не указан, значит валидация не нужна
         If directoryPath = String.Empty Then
             Return True

@@ -178,7 +178,7 @@ Namespace Assembly.Views
             AssemblyController.DeleteAssembly()
         End Sub
 
-        Function GetAssembliesByManProc() As String Implements IAssembly.GetAssembliesByManProc
+        Function GetAssembliesByManProc() As String Implements IAssemblyBase.GetAssembliesByManProc
             _log.WarnFormat("AssemblyContentView - Начали IAssembly.GetAssembliesByManProc")
             Return AssemblyController.GetAssembliesForManProc()
         End Function
@@ -194,7 +194,7 @@ Namespace Assembly.Views
             AssemblyController.UpdateFirstMeetingAndSendStatistic()
         End Sub
 
-        Function GetAssemblyListByManProcByType() As String Implements IAssembly.GetAssemblyListByManProcByType
+        Function GetAssemblyListByManProcByType() As String Implements IAssemblyBase.GetAssemblyListByManProcByType
             _log.WarnFormat("AssemblyContentView - начали IAssembly.GetAssemblyListByManProcByType")
             Return AssemblyController.GetAssemblyListByType()
         End Function
@@ -458,11 +458,11 @@ Namespace Assembly.Views
             Return certificate?.SerialNumber
         End Function
 
-        Sub ShowAlert(json As String) Implements IPdfForm.ShowAlert
+        Sub ShowAlert(json As String) Implements IAssembly.ShowAlert
             Alert.Info(Nothing, json)
         End Sub
 
-        Function ElrolorSendAboutAssembly(json As String) As String Implements IAssembly.ElrolorSendAboutAssembly
+        Function ElrolorSendAboutAssembly(json As String) As String Implements IExternalElrolorSub.ElrolorSendAboutAssembly
             _log.Warn("AssemblyContentView - начали IAssembly.ElrolorSendAboutAssembly")
             Dim res As String = Nothing ' результат - Json собраний
 
@@ -482,11 +482,11 @@ Namespace Assembly.Views
             Return res
         End Function
 
-        Function GetLinkEfrsbMessageText() As String Implements IAssembly.GetLinkEfrsbMessageText
+        Function GetLinkEfrsbMessageText() As String Implements IExternalElrolorSub.GetLinkEfrsbMessageText
             Return AssemblyController.GetEfrsbDataLinkText()
         End Function
 
-        Function ElrolorSendAboutResults(json As String) As String Implements IAssembly.ElrolorSendAboutResults
+        Function ElrolorSendAboutResults(json As String) As String Implements IExternalElrolorSub.ElrolorSendAboutResults
             _log.Warn("AssemblyContentView - начали IAssembly.ElrolorSendAboutResults")
             Dim res As String = Nothing ' Результат - Json собраний
             Dim EfrsbModel As DataAboutMessageEfrsbModel = AssemblyController.ShowResultEfrsbMessageForm()
@@ -502,7 +502,7 @@ Namespace Assembly.Views
             Return res
         End Function
 
-        Function GetLinkEfrsbMessageResultText() As String Implements IAssembly.GetLinkEfrsbMessageResultText
+        Function GetLinkEfrsbMessageResultText() As String Implements IExternalElrolorSub.GetLinkEfrsbMessageResultText
             Return AssemblyController.GetDataLinkText()
         End Function
 
@@ -533,7 +533,7 @@ Namespace Assembly.Views
             End If
         End Sub
 
-        Sub OpenRequestContractKommersant() Implements IAssembly.OpenRequestContractKommersant
+        Sub OpenRequestContractKommersant() Implements IExternalElrolorSub.OpenRequestContractKommersant
             _log.Warn("AssemblyContentView - начали IAssembly.OpenRequestContractKommersant")
             AssemblyController.AttachNotificationDocument()
         End Sub
@@ -637,27 +637,27 @@ Namespace Assembly.Views
             AssemblyController.OpenAssemblyDocument(json, Assembly)
         End Sub
 
-        Function GetProcedureId() As String Implements IAssembly.GetProcedureId
+        Function GetProcedureId() As String Implements IExternalProcedureInfo.GetProcedureId
             _log.Warn("AssemblyContentView - начали IAssembly.GetProcedureId")
             Return AssemblyController.GetProcedureId()
         End Function
 
-        Function GetDebtorAddress() As String Implements IAssembly.GetDebtorAddress
+        Function GetDebtorAddress() As String Implements IExternalDebtorInfo.GetDebtorAddress
             _log.Warn("AssemblyContentView - начали IAssembly.GetDebtorAddress")
             Return AssemblyController.GetDebtorAddress()
         End Function
 
-        Function GetJudgeInfo() As String Implements IAssembly.GetJudgeInfo
+        Function GetJudgeInfo() As String Implements IExternalProcedureInfo.GetJudgeInfo
             _log.Warn("AssemblyContentView - начали IAssembly.GetJudgeInfo")
             Return AssemblyController.GetJudgeInfo()
         End Function
 
-        Function GetManagerWorkAddress() As String Implements IAssembly.GetManagerWorkAddress
+        Function GetManagerWorkAddress() As String Implements IExternalManagerInfo.GetManagerWorkAddress
             _log.Warn("AssemblyContentView - начали IAssembly.GetManagerWorkAddress")
             Return AssemblyController.GetManagerWorkAddress()
         End Function
 
-        Function GetDebtorName() As String Implements IAssembly.GetDebtorName
+        Function GetDebtorName() As String Implements IExternalDebtorInfo.GetDebtorName
             _log.Warn("AssemblyContentView - начали IAssembly.GetDebtorName")
             Return AssemblyController.GetDebtorName()
         End Function
@@ -778,7 +778,7 @@ Namespace Assembly.Views
             Return gartaro.datamart.Client.PrepareUrlArgument_auth(licenseId, licenseKey, manager, Nothing)
         End Function
 
-        Public Function GetAuthForDatamartUrl() As String Implements IExternalDocuments.GetAuthForDatamartUrl
+        Public Function GetAuthForDatamartUrl() As String Implements IAssembly.GetAuthForDatamartUrl
             Logger.Debug("...ЭлектроКК - получение данных для авторизации")
             ' The page gets the committee page address and the auth argument as one JSON object
             ' with keys datamart_url and auth.
@@ -793,11 +793,11 @@ Namespace Assembly.Views
             Return (New JavaScriptSerializer().Serialize(resDictionary))
         End Function
 
-        Public Function GetBaseDatamartUrl() As String Implements IExternalProcedureInfo.GetBaseDatamartUrl
+        Public Function GetBaseDatamartUrl() As String Implements IAssembly.GetBaseDatamartUrl
             Return Settings.Instance.DataMartLink
         End Function
 
-        Public Function GetProductEdition() As String Implements IExternalProcedureInfo.GetProductEdition
+        Public Function GetProductEdition() As String Implements IAssembly.GetProductEdition
             Return Global.CreditorClaims.WorkspaceState.ProductEdition
         End Function
 
@@ -806,11 +806,11 @@ Namespace Assembly.Views
             Return ManagerPhone
         End Function
 
-        Public Sub OpenUrl(link As String) Implements IExternalDocuments.OpenUrl
+        Public Sub OpenUrl(link As String) Implements IAssembly.OpenUrl
             AssemblyController.OpenInInternetExplorer(link)
         End Sub
 
-        Public Sub OpenDatamartUrl(url As String) Implements IExternalDocuments.OpenDatamartUrl
+        Public Sub OpenDatamartUrl(url As String) Implements IAssembly.OpenDatamartUrl
             ' The auth argument is appended with "&", so the url passed in must already contain a
             ' query string.
             AssemblyController.OpenInInternetExplorer($"{Settings.Instance.DataMartLink}{url}&auth={GetAuth()}")
@@ -821,7 +821,7 @@ Namespace Assembly.Views
         ''' Authorisation is renewed on every call. The Boolean result goes to the page as the text
         ''' "True" or "False".
         ''' </summary>
-        Public Function CheckDatamartConnection() As String Implements IExternalProcedureInfo.CheckDatamartConnection
+        Public Function CheckDatamartConnection() As String Implements IAssembly.CheckDatamartConnection
             '----> Насильно пробуем авторизоваться - т.к. мы могли за время сидения в открытом собрании потерять авторизацю
             Dim licenseId = LicenseManager2.CurrentLicense.license_id
             Dim LicenseKey = LicenseManager2.ContractNumber
@@ -831,7 +831,7 @@ Namespace Assembly.Views
                                                                              Common.g_IsProPlus))
         End Function
 
-        Public Function CreateNewAssemblyOnDatamart(json As String) As String Implements IExternalDocuments.CreateNewAssemblyOnDatamart
+        Public Function CreateNewAssemblyOnDatamart(json As String) As String Implements IAssembly.CreateNewAssemblyOnDatamart
             Logger.DebugFormat("...ЭлектроКК - Назначение нового заседания комитета кредиторов и регистрация его на витрине")
             Dim res As New gartaro.datamart.Client.CreateAssemblyResponse
             Try
@@ -970,7 +970,7 @@ Namespace Assembly.Views
             End If
         End Sub
 
-        Public Function DeleteAssemblyOnDatamart(json As String) As String Implements IExternalDocuments.DeleteAssemblyOnDatamart
+        Public Function DeleteAssemblyOnDatamart(json As String) As String Implements IAssembly.DeleteAssemblyOnDatamart
             Dim res As New gartaro.datamart.Client.DeleteAssemblyResponse
             Try
                 Dim licenseId = LicenseManager2.CurrentLicense.license_id
@@ -1050,19 +1050,19 @@ Namespace Assembly.Views
             Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, EmployerCommand)
         End Function
 
-        Public Function GetSupportIsActive() As Boolean Implements IExternalDocuments.GetSupportIsActive
+        Public Function GetSupportIsActive() As Boolean Implements IAssembly.GetSupportIsActive
             Global.CreditorClaims.WorkspaceState.nks()
             ' Only dates are compared, so support counts as active through the whole of its last
             ' day.
             Return Global.CreditorClaims.WorkspaceState.MaxSupportDate.Date >= Date.Now.Date
         End Function
 
-        Public Function GetIsLite() As Boolean Implements IExternalDocuments.GetIsLite
+        Public Function GetIsLite() As Boolean Implements IAssembly.GetIsLite
             Global.CreditorClaims.WorkspaceState.nks()
             Return Common.g_IsLite
         End Function
 
-        Public Function OpenSite(url As String) As String Implements IExternalDocuments.OpenSite
+        Public Function OpenSite(url As String) As String Implements IAssembly.OpenSite
             Dim jsonSerializer = New JavaScriptSerializer()
             Dim ex As String = String.Empty
             Try
@@ -1080,7 +1080,7 @@ Namespace Assembly.Views
             End If
         End Function
 
-        Public Sub OpenSupportLink(assemblyId As String) Implements IExternalDocuments.OpenSupportLink
+        Public Sub OpenSupportLink(assemblyId As String) Implements IAssembly.OpenSupportLink
             Try
                 Dim messageCode As Integer = 0
                 ' Despite its name, assemblyId is the integer code of a help article. Non-numeric
@@ -1110,17 +1110,17 @@ Namespace Assembly.Views
             Process.Start("iexplore.exe", url)
         End Sub
 
-        Public Sub MailToSupport() Implements IExternalDocuments.MailToSupport
+        Public Sub MailToSupport() Implements IAssembly.MailToSupport
             ' The mailto: URI opens a new message to the support address in the default mail
             ' client.
             System.Diagnostics.Process.Start("mailto:" & Settings.Instance.SupportEmail)
         End Sub
 
-        Public Sub ShowActivateSupport() Implements IExternalDocuments.ShowActivateSupport
+        Public Sub ShowActivateSupport() Implements IAssembly.ShowActivateSupport
             LicenseManager3.OpenDordadorBuyPage()
         End Sub
 
-        Public Function GetIsLocalDB() As Boolean Implements IExternalDocuments.GetIsLocalDB
+        Public Function GetIsLocalDB() As Boolean Implements IAssembly.GetIsLocalDB
             Return Settings.Instance.IsLocalDB
         End Function
 #End Region

@@ -222,7 +222,7 @@ Namespace App.Hashing
             AssemblyController.DeleteAssembly()
         End Sub
 
-        Public Function GetAssembliesByManProc() As String Implements IAssembly.GetAssembliesByManProc
+        Public Function GetAssembliesByManProc() As String Implements IAssemblyBase.GetAssembliesByManProc
             Log.WarnFormat("AssemblyContentView - Начали IAssembly.GetAssembliesByManProc")
             Return AssemblyController.GetAssembliesForManProc()
         End Function
@@ -237,7 +237,7 @@ Namespace App.Hashing
             AssemblyController.ProcessFirstMeeting()
         End Sub
 
-        Public Function GetAssemblyListByManProcByType() As String Implements IAssembly.GetAssemblyListByManProcByType
+        Public Function GetAssemblyListByManProcByType() As String Implements IAssemblyBase.GetAssemblyListByManProcByType
             Log.WarnFormat("AssemblyContentView - начали IAssembly.GetAssemblyListByManProcByType")
             Return AssemblyController.GetAssemblyListByManProcByType()
         End Function
@@ -377,26 +377,26 @@ Namespace App.Hashing
         End Function
 
         '1813
-        Public Sub SetDocumentsGenerationType(typeIsTemplate As Boolean) Implements IAssembly.SetDocumentsGenerationType
+        Public Sub SetDocumentsGenerationType(typeIsTemplate As Boolean) Implements IExternalDocuments.SetDocumentsGenerationType
             Log.Warn("AssemblyContentView - начали IAssembly.SetDocumentsGenerationType")
             AssemblyController.SetDocumentsGenerationType(typeIsTemplate)
         End Sub
 
         '1813
-        Public Function GetDocumentsGenerationType() As Boolean Implements IAssembly.GetDocumentsGenerationType
+        Public Function GetDocumentsGenerationType() As Boolean Implements IExternalDocuments.GetDocumentsGenerationType
             Log.Warn("AssemblyContentView - начали IAssembly.GetDocumentsGenerationType")
             Return AssemblyController.GetDocumentsGenerationType()
         End Function
 
 
-        Public Sub GenerateNotify(val As String) Implements IAssembly.GenerateNotify
+        Public Sub GenerateNotify(val As String) Implements IExternalDocuments.GenerateNotify
             Log.Warn("AssemblyContentView - начали IAssembly.GenerateNotify")
 
             AssemblyController.GenerateAssemblyDocuments(val, False)
 
         End Sub
 
-        Public Sub GenerateNotifyPackage(val As String, eEfrsbSetting As Boolean) Implements IAssembly.GenerateNotifyPackage
+        Public Sub GenerateNotifyPackage(val As String, eEfrsbSetting As Boolean) Implements IExternalDocuments.GenerateNotifyPackage
             Log.Warn("AssemblyContentView - начали IAssembly.GenerateNotifyPackage")
             AssemblyController.GenerateAssemblyDocuments(val, eEfrsbSetting)
         End Sub
@@ -404,7 +404,7 @@ Namespace App.Hashing
         ''' <summary>
         ''' #1316
         ''' </summary>
-        Public Sub CommandNotImplemented(IsCWorkerAssembly As Boolean, IsDevelopers As Boolean) Implements IAssembly.CommandNotImplemented
+        Public Sub CommandNotImplemented(IsCWorkerAssembly As Boolean, IsDevelopers As Boolean) Implements IExternalDocuments.CommandNotImplemented
             Log.Warn("AssemblyContentView - начали IExternalDocuments.CommandNotImplemented")
             ' The developers flag is checked last, so it wins when both flags are True.
             Dim TypeAssembly = "комитета кредиторов"
@@ -418,19 +418,19 @@ Namespace App.Hashing
             Alert.Info(Nothing, String.Format("Для {0} формирование Уведомления о собрании в формате PDF находится в процессе разработки", TypeAssembly))
         End Sub
 
-        Public Sub PrintEnvelope(EnvelopeList As String) Implements IAssembly.PrintEnvelope
+        Public Sub PrintEnvelope(EnvelopeList As String) Implements IExternalDocuments.PrintEnvelope
             Log.Warn("AssemblyContentView - начали IAssembly.PrintEnvelope")
             AssemblyController.PrintEnvelopes(EnvelopeList)
         End Sub
 
-        Public Function GetFoldersForNotificationDocs() As String Implements IAssembly.GetFoldersForNotificationDocs
+        Public Function GetFoldersForNotificationDocs() As String Implements IExternalDocuments.GetFoldersForNotificationDocs
             Log.Warn("AssemblyContentView - начали IExternalDocuments.GetFoldersForNotificationDocs")
             Return AssemblyController.EnsureAttachedFilesPath()
         End Function
 
         Public Sub SaveNotificationAsPDF(idParticipants As String,
                                          IsWorkerAssembly As Boolean,
-                                         modelForGenerateNotification As String) Implements IAssembly.SaveNotificationAsPDF
+                                         modelForGenerateNotification As String) Implements IExternalDocuments.SaveNotificationAsPDF
             Log.Warn("AssemblyContentView - начали IExternalDocuments.SaveNotificationAsPDF")
 
             ' Only some fields are copied from the page's model. генерироватьПакетно is taken from
@@ -481,7 +481,7 @@ Namespace App.Hashing
         ''' dialog closes with Ignore. It returns Nothing for any other result. The Return inside
         ''' Using still disposes the form.
         ''' </summary>
-        Public Function ShowDigitalSignatureDialog(Guid As String) As String Implements IAssembly.ShowDigitalSignatureDialog
+        Public Function ShowDigitalSignatureDialog(Guid As String) As String Implements IExternalDocuments.ShowDigitalSignatureDialog
             ' Подготавливаем фоновый браузер для выполнения следующей команды
             MIRENOR.API.WebBrowserSettings.UserCacheFolder = System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData), "EvvoTo\AMA\WebView2_Cache\")
 
@@ -519,7 +519,7 @@ Namespace App.Hashing
 
 #Region "AssemblyContentView Interface IExternalElrolorSub implementation"
 
-        Public Function ElrolorSendAboutAssembly(val As String) As String Implements IAssembly.ElrolorSendAboutAssembly
+        Public Function ElrolorSendAboutAssembly(val As String) As String Implements IExternalElrolorSub.ElrolorSendAboutAssembly
             Log.Warn("AssemblyContentView - начали IAssembly.ElrolorSendAboutAssembly")
             Dim serializeObject As String = Nothing
             ' The meeting JSON is updated and saved only when the message edit returns data.
@@ -542,11 +542,11 @@ Namespace App.Hashing
             Return serializeObject
         End Function
 
-        Public Function GetLinkEfrsbMessageText() As String Implements IAssembly.GetLinkEfrsbMessageText
+        Public Function GetLinkEfrsbMessageText() As String Implements IExternalElrolorSub.GetLinkEfrsbMessageText
             Return AssemblyController.GetEfrsbDataLinkText()
         End Function
 
-        Public Function ElrolorSendAboutResults(val As String) As String Implements IAssembly.ElrolorSendAboutResults
+        Public Function ElrolorSendAboutResults(val As String) As String Implements IExternalElrolorSub.ElrolorSendAboutResults
             Log.Warn("AssemblyContentView - начали IAssembly.ElrolorSendAboutResults")
             Dim serializeObject As String = Nothing
             ' As above, the results fields are written and saved only when the results message
@@ -566,7 +566,7 @@ Namespace App.Hashing
             Return serializeObject
         End Function
 
-        Public Function GetLinkEfrsbMessageResultText() As String Implements IAssembly.GetLinkEfrsbMessageResultText
+        Public Function GetLinkEfrsbMessageResultText() As String Implements IExternalElrolorSub.GetLinkEfrsbMessageResultText
             Return AssemblyController.GetEfrsbLinkText()
         End Function
 
@@ -594,7 +594,7 @@ Namespace App.Hashing
 
 #Region "AssemblyContentView Interface IExternalProcedureInfo implementation"
 
-        Public Sub OpenRequestContractKommersant() Implements IAssembly.OpenRequestContractKommersant
+        Public Sub OpenRequestContractKommersant() Implements IExternalElrolorSub.OpenRequestContractKommersant
             Log.Warn("AssemblyContentView - начали IAssembly.OpenRequestContractKommersant")
             AssemblyController.OpenEfrsbDocument()
         End Sub
@@ -705,32 +705,32 @@ Namespace App.Hashing
 #End Region
 
         '#1240
-        Public Sub GenerateTemplateById(val As String, id As String) Implements IAssembly.GenerateTemplateById
+        Public Sub GenerateTemplateById(val As String, id As String) Implements IExternalDocuments.GenerateTemplateById
             Log.Warn("AssemblyContentView - начали IAssembly.GenerateTemplateById")
             AssemblyController.OpenAssemblyDocument(val, id)
         End Sub
 
-        Public Function GetProcedureId() As String Implements IAssembly.GetProcedureId
+        Public Function GetProcedureId() As String Implements IExternalProcedureInfo.GetProcedureId
             Log.Warn("AssemblyContentView - начали IAssembly.GetProcedureId")
             Return AssemblyController.GetProcedureId()
         End Function
 
-        Public Function GetDebtorAddress() As String Implements IAssembly.GetDebtorAddress
+        Public Function GetDebtorAddress() As String Implements IExternalDebtorInfo.GetDebtorAddress
             Log.Warn("AssemblyContentView - начали IAssembly.GetDebtorAddress")
             Return AssemblyController.GetDebtorAddress()
         End Function
 
-        Public Function GetJudgeInfo() As String Implements IAssembly.GetJudgeInfo
+        Public Function GetJudgeInfo() As String Implements IExternalProcedureInfo.GetJudgeInfo
             Log.Warn("AssemblyContentView - начали IAssembly.GetJudgeInfo")
             Return AssemblyController.GetJudgeInfo()
         End Function
 
-        Public Function GetManagerWorkAddress() As String Implements IAssembly.GetManagerWorkAddress
+        Public Function GetManagerWorkAddress() As String Implements IExternalManagerInfo.GetManagerWorkAddress
             Log.Warn("AssemblyContentView - начали IAssembly.GetManagerWorkAddress")
             Return AssemblyController.GetManagerWorkAddress()
         End Function
 
-        Public Function GetDebtorName() As String Implements IAssembly.GetDebtorName
+        Public Function GetDebtorName() As String Implements IExternalDebtorInfo.GetDebtorName
             Log.Warn("AssemblyContentView - начали IAssembly.GetDebtorName")
             Return AssemblyController.GetDebtorName()
         End Function
@@ -747,7 +747,7 @@ Namespace App.Hashing
         End Function
 
         '#1589
-        Public Sub GenerateBulletinPackage(val As String, textToDisplay As Boolean) Implements IAssembly.GenerateBulletinPackage
+        Public Sub GenerateBulletinPackage(val As String, textToDisplay As Boolean) Implements IExternalDocuments.GenerateBulletinPackage
             Log.Warn("AssemblyContentView - начали IAssembly.GenerateBulletinPackage")
             AssemblyController.PrintBulletins(val, textToDisplay)
         End Sub
@@ -763,7 +763,7 @@ Namespace App.Hashing
             Return AssemblyController.GetProcedureAgendaFull()
         End Function
 
-        Public Sub GenerateVoteList() Implements IAssembly.GenerateVoteList
+        Public Sub GenerateVoteList() Implements IExternalDocuments.GenerateVoteList
             Log.Warn("AssemblyContentView - начали IAssembly.GenerateVoteList")
             AssemblyController.ShowWebDocuments()
         End Sub
@@ -1119,7 +1119,7 @@ Namespace App.Hashing
         ''' <summary>
         ''' Проверить, есть ли у пользователя действующая поддержка
         ''' </summary>
-        Public Function GetSupportIsActive() As Boolean Implements IExternalManagerInfo.GetSupportIsActive
+        Public Function GetSupportIsActive() As Boolean Implements IAssembly.GetSupportIsActive
             ' The license is reinitialised on every call so the expiry reflects the current
             ' license. Only the date parts are compared, so support counts as active through the
             ' whole of its last day.
@@ -1132,7 +1132,7 @@ Namespace App.Hashing
 #End Region
 
 #Region "IExternalMeetingNotification members"
-        Public Function GetIsLite() As Boolean Implements IExternalManagerInfo.GetIsLite
+        Public Function GetIsLite() As Boolean Implements IAssembly.GetIsLite
             WorkspaceState.InitializeLicense()
             Return Common.g_IsLite
         End Function
@@ -1142,7 +1142,7 @@ Namespace App.Hashing
         ''' False and the exception text. Only a failure of the fallback launch in StartSite
         ''' produces the error form.
         ''' </summary>
-        Public Function OpenSite(url As String) As String Implements IExternalManagerInfo.OpenSite
+        Public Function OpenSite(url As String) As String Implements IAssembly.OpenSite
             Dim serializer As New JavaScriptSerializer()
             Dim errorText As String = String.Empty
             Try
@@ -1161,7 +1161,7 @@ Namespace App.Hashing
         ''' A non-numeric article id is logged and nothing is opened. The JSON result of OpenSite is
         ''' not used here.
         ''' </summary>
-        Public Sub OpenSupportLink(articleId As String) Implements IExternalManagerInfo.OpenSupportLink
+        Public Sub OpenSupportLink(articleId As String) Implements IAssembly.OpenSupportLink
             Try
                 Dim id As Integer = 0
                 If Integer.TryParse(articleId, id) Then
@@ -1191,15 +1191,15 @@ Namespace App.Hashing
             Process.Start("iexplore.exe", url)
         End Sub
 
-        Public Sub MailToSupport() Implements IExternalManagerInfo.MailToSupport
+        Public Sub MailToSupport() Implements IAssembly.MailToSupport
             Process.Start("mailto:" & Settings.Instance.SupportEmail)
         End Sub
 
-        Public Sub ShowActivateSupport() Implements IExternalManagerInfo.ShowActivateSupport
+        Public Sub ShowActivateSupport() Implements IAssembly.ShowActivateSupport
             CreditorClaims.LicenseManager.OpenDordadorSite()
         End Sub
 
-        Public Function GetIsLocalDB() As Boolean Implements IExternalManagerInfo.GetIsLocalDB
+        Public Function GetIsLocalDB() As Boolean Implements IAssembly.GetIsLocalDB
             Return Settings.Instance.IsLocalDB
         End Function
 
