@@ -6,7 +6,7 @@ Namespace ManagerProcedureForms
     ''' contract number. The EventArgs constructor also attaches a diagnostic archive.
     ''' </summary>
     Public Class DiagnosticReporter
-        Inherits BackgroundTaskBase
+        Inherits ScheduledTask
 
         Private _exceptionClassName As String = Nothing
         Private _exceptionMessage As String = Nothing

@@ -372,7 +372,7 @@ Namespace ManagerProcedureForms
             Dim store As New LicenseStore()
             Try
                 If Not store.Flags.ContainsKey("__UD__") Then
-                    store.Flags.Add(New LicenseField("__UD__", DateTime.Now))
+                    store.Flags.Add(New ConfigItem("__UD__", DateTime.Now))
                 Else
                     store.Flags("__UD__").AsDateTime = DateTime.Now
                 End If
@@ -386,7 +386,7 @@ Namespace ManagerProcedureForms
             Dim store As New LicenseStore()
             Try
                 If Not store.Flags.ContainsKey("__UD__") Then
-                    store.Flags.Add(New LicenseField("__UD__", DateTime.Now))
+                    store.Flags.Add(New ConfigItem("__UD__", DateTime.Now))
                 End If
                 store.Save()
             Finally

@@ -6,34 +6,34 @@ Namespace ManagerProcedureForms
 Public Class FlagItemCollection
     Inherits System.Collections.CollectionBase
 
-    Private Shared Log As log4net.ILog = log4net.LogManager.GetLogger(GetType(LicenseField))
+    Private Shared Log As log4net.ILog = log4net.LogManager.GetLogger(GetType(ConfigItem))
 
-    Default Public Property Item(ByVal index As Integer) As LicenseField
+    Default Public Property Item(ByVal index As Integer) As ConfigItem
         Get
-            Return (CType(List(index), LicenseField))
+            Return (CType(List(index), ConfigItem))
         End Get
-        Set(ByVal Value As LicenseField)
+        Set(ByVal Value As ConfigItem)
             List(index) = Value
         End Set
     End Property
 
-    Default Public Property Item(ByVal name As String) As LicenseField
+    Default Public Property Item(ByVal name As String) As ConfigItem
         Get
             ' Returns the first item whose Name matches, or Nothing if none does.
             Dim EnumProcedure As IEnumerator
             EnumProcedure = List.GetEnumerator()
             While (EnumProcedure.MoveNext())
-                If CType(EnumProcedure.Current, LicenseField).Name = name Then
-                    Return CType(EnumProcedure.Current, LicenseField)
+                If CType(EnumProcedure.Current, ConfigItem).Name = name Then
+                    Return CType(EnumProcedure.Current, ConfigItem)
                 End If
             End While
             Return Nothing
         End Get
-        Set(ByVal Value As LicenseField)
+        Set(ByVal Value As ConfigItem)
             If Value Is Nothing Then Throw New NullReferenceException
 
             For i As Integer = 0 To List.Count - 1
-                If CType(List(i), LicenseField).Name = Value.Name Then
+                If CType(List(i), ConfigItem).Name = Value.Name Then
                     List(i) = Value
                     Exit Property
                 End If
@@ -42,22 +42,22 @@ Public Class FlagItemCollection
         End Set
     End Property
 
-    Public Function Add(ByVal value As LicenseField) As Integer
+    Public Function Add(ByVal value As ConfigItem) As Integer
         Return (List.Add(value))
     End Function
 
-    Public Function IndexOf(ByVal value As LicenseField) As Integer
+    Public Function IndexOf(ByVal value As ConfigItem) As Integer
         Return (List.IndexOf(value))
     End Function
 
-    Public Sub Insert(ByVal index As Integer, ByVal value As LicenseField)
+    Public Sub Insert(ByVal index As Integer, ByVal value As ConfigItem)
         List.Insert(index, value)
     End Sub
 
     ''' <summary>
     ''' CollectionBase throws ArgumentException if the value isn't in the list.
     ''' </summary>
-    Public Sub Remove(ByVal value As LicenseField)
+    Public Sub Remove(ByVal value As ConfigItem)
         List.Remove(value)
     End Sub
 
@@ -65,7 +65,7 @@ Public Class FlagItemCollection
         Dim EnumProcedure As IEnumerator
         EnumProcedure = List.GetEnumerator()
         While (EnumProcedure.MoveNext())
-            If CType(EnumProcedure.Current, LicenseField).Name = name Then
+            If CType(EnumProcedure.Current, ConfigItem).Name = name Then
                 Return True
             End If
         End While
@@ -73,19 +73,19 @@ Public Class FlagItemCollection
     End Function
 
     Protected Overrides Sub OnInsert(ByVal index As Integer, ByVal value As Object)
-        If Not (TypeOf value Is LicenseField) Then
+        If Not (TypeOf value Is ConfigItem) Then
             Throw New ArgumentException("value must be of type FlagItem.", "value")
         End If
     End Sub
 
     Protected Overrides Sub OnRemove(ByVal index As Integer, ByVal value As Object)
-        If Not (TypeOf value Is LicenseField) Then
+        If Not (TypeOf value Is ConfigItem) Then
             Throw New ArgumentException("value must be of type FlagItem.", "value")
         End If
     End Sub
 
     Protected Overrides Sub OnSet(ByVal index As Integer, ByVal oldValue As Object, ByVal newValue As Object)
-        If Not (TypeOf newValue Is LicenseField) Then
+        If Not (TypeOf newValue Is ConfigItem) Then
             Throw New ArgumentException("newValue must be of type FlagItem.", "newValue")
         End If
     End Sub
@@ -95,7 +95,7 @@ Public Class FlagItemCollection
     ''' so Nothing can never be stored.
     ''' </summary>
     Protected Overrides Sub OnValidate(ByVal value As Object)
-        If Not (TypeOf value Is LicenseField) Then
+        If Not (TypeOf value Is ConfigItem) Then
             Throw New ArgumentException("value must be of type FlagItem.")
         End If
     End Sub

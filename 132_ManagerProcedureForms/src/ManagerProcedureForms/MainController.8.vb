@@ -269,7 +269,7 @@ Partial Public Class MainController
         Return PrepareCurrentReport()
     End Function
 
-    Private Sub OnConnectivityChecked(sender As Object, e As RunWorkerCompletedEventArgs)
+    Private Sub OnConnectivityChecked(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
         Dim propertiesForm As PropertiesForm
         Dim isOpen As Boolean
         ' e.Result is read as a Boolean. A missing result converts to False and is treated as no

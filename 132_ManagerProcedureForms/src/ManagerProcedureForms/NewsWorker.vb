@@ -8,7 +8,7 @@ Namespace ManagerProcedureForms
     ''' If the first attempt fails, it retries once a minute.
     ''' </summary>
     Public Class NewsWorker
-        Inherits BackgroundTaskBase
+        Inherits ScheduledTask
         Private ReadOnly _log As log4net.ILog
 
         Public Sub New()

@@ -9,7 +9,7 @@ Namespace ManagerProcedureForms
 ''' JSON under the user's roaming AppData.
 ''' </summary>
 Public Class PauProfileUpdater
-    Inherits BackgroundTaskBase
+    Inherits ScheduledTask
     Private ReadOnly _log As log4net.ILog
     Private ReadOnly Property PAUProfilePath() As String
         Get

@@ -7,7 +7,7 @@ Namespace ManagerProcedureForms
 ''' authorisation succeeds.
 ''' </summary>
 Public Class WorkCalendarUpdater
-    Inherits BackgroundTaskBase
+    Inherits ScheduledTask
     Private ReadOnly _log As log4net.ILog
 
     Public Sub New()

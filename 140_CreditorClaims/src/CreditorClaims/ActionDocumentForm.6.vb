@@ -427,7 +427,7 @@ Partial Public Class ActionDocumentForm
     ''' without a key keep their value. Every element of tables must be a PropsDataTable, or the For
     ''' Each cast throws.
     ''' </summary>
-    Private Sub ApplyDictionaryValues(ByVal values As Dictionary(Of String, String), ByVal tables As Collections.ArrayList)
+    Private Sub ApplyDictionaryValues(ByVal values As Dictionary(Of String, String), ByVal tables As System.Collections.ArrayList)
         For Each one As InternalDS.PropsDataTable In tables
             For Each item As InternalDS.PropsRow In one.Rows
                 If values.ContainsKey(item.dataname) Then
@@ -441,7 +441,7 @@ Partial Public Class ActionDocumentForm
     ''' Dictionaries and tables are paired by position: values(i) goes into tables(i). Tables must
     ''' hold at least values.Count entries, or the index throws. Extra tables are left untouched.
     ''' </summary>
-    Private Sub ApplyDictionaryListValues(ByVal values As List(Of Dictionary(Of String, String)), ByVal tables As Collections.ArrayList)
+    Private Sub ApplyDictionaryListValues(ByVal values As List(Of Dictionary(Of String, String)), ByVal tables As System.Collections.ArrayList)
         For i As Integer = 0 To values.Count - 1
             Dim params As Dictionary(Of String, String) = values(i)
             Dim row As InternalDS.PropsDataTable = CType(tables(i), InternalDS.PropsDataTable)

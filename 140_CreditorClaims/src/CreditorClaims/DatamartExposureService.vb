@@ -330,7 +330,7 @@ Namespace CreditorClaims
 			Return messageResult.ToString()
 		End Function
 
-		Private Sub AddExposureInMessage(ByRef messageResult As StringBuilder, ByVal exposureData As ExposureRecipients)
+		Private Sub AddExposureInMessage(ByRef messageResult As System.Text.StringBuilder, ByVal exposureData As ExposureRecipients)
 			messageResult.Append("Для передачи на Витрину данных LORDATEC")
 			' ToAll takes precedence. When it is set, the chosen paid organisers are not listed,
 			' even if ToSelectedPro is also set.

@@ -14,7 +14,7 @@ Public Class UserListForm
         OBVEVO.Analytics.GoogleAnalytics.Instance.SendScreen(Me.Text)
     End Sub
 
-    Private m_admin_ids As Collections.Hashtable = New Collections.Hashtable
+    Private m_admin_ids As System.Collections.Hashtable = New System.Collections.Hashtable
 
     Private Sub FormUserList_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Left -= 120

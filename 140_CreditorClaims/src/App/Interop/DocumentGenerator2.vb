@@ -101,7 +101,7 @@ Public Class DocumentGenerator2
             ByVal insertInDB As Boolean,
             ByVal efrsbSended As Boolean, ByVal ods As InternalDS, ByVal contr As MailOutManager,
             ByVal setDateSendEfrsb As Boolean,
-            ByVal documentId As Guid, ByVal resultPath() As String, ByVal replaceInFolder As Collections.ArrayList,
+            ByVal documentId As Guid, ByVal resultPath() As String, ByVal replaceInFolder As System.Collections.ArrayList,
             Optional ByVal groupByAdress As Boolean = False,
             Optional ByVal mergeDocuments As Boolean = False, Optional ByVal numerateDoc As Boolean = False,
             Optional ByVal clearHash As Boolean = False,
@@ -152,7 +152,7 @@ Public Class DocumentGenerator2
             ' Объединение всех файлов ВОРД в один
             Dim genPath As String = GeneratorUtil.GenerateTmpFileName(
                 GenerationBO.GetDocumentName(documentRow.name, String.Empty), True, GeneratorUtil.FileExtension.Doc)
-            Dim tmpPath As String = ComBO.MoreWordInSingle(genPath, New Collections.ArrayList(listPath))
+            Dim tmpPath As String = ComBO.MoreWordInSingle(genPath, New System.Collections.ArrayList(listPath))
             ' The list now holds only the merged file, so the copy and open loops below handle
             ' just that one.
             listPath = New List(Of String) From {
@@ -187,10 +187,10 @@ Public Class DocumentGenerator2
                                                    ByVal efrsbSended As Boolean,
                                                    ByVal setDateSendEfrsb As Boolean,
                                                    ByVal childDocumentId As Guid,
-                                                   ByVal textArr As Collections.ArrayList,
+                                                   ByVal textArr As System.Collections.ArrayList,
                                                    ByVal datesSend As DateTime,
-                                                   ByVal alldoc As Collections.ArrayList,
-                                                   ByVal datesPubl As Collections.ArrayList,
+                                                   ByVal alldoc As System.Collections.ArrayList,
+                                                   ByVal datesPubl As System.Collections.ArrayList,
                                                    Optional ByVal word As String = "",
                                                    Optional ByVal isLoadAnswer As Boolean = False,
                                                    Optional ByVal ownerWindow As IWin32Window = Nothing)

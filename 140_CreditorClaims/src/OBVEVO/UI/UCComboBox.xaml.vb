@@ -17,7 +17,7 @@ Partial Public Class UCComboBox
     ''' <summary>
     ''' Before Init this does nothing.
     ''' </summary>
-    Sub Refresh(ByVal items As Collections.IList, Optional ByVal selectedIndex As Integer = -1)
+    Sub Refresh(ByVal items As System.Collections.IList, Optional ByVal selectedIndex As Integer = -1)
         If State IsNot Nothing Then
             State.LoadItems(items, selectedIndex)
         End If
