@@ -11,7 +11,7 @@ Namespace ManagerProcedureForms
 ''' Класс для отображения страницы с подгруженной подстраницей. Используется как родительский класс.
 ''' </summary>
 Public Class AnalyticsBrowserPage
-    Inherits AmaFormBase
+    Inherits BaseContentView
     Implements OBVEVO.WebForms.Interfaces.IAnalyticsExternal
 
     Private Shared _logger As ILog = LogManager.GetLogger(GetType(AnalyticsBrowserPage))

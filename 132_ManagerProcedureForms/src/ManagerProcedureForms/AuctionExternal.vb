@@ -175,7 +175,7 @@ Namespace ManagerProcedureForms
     End Class
 
     Public Class AuctionWorkflowController
-        Inherits CommandHostBase
+        Inherits GridViewBase
 
         Private _log As ILog = LogManager.GetLogger(GetType(AuctionWorkflowController))
 

@@ -15,7 +15,7 @@ Imports GARTARO.UserPermission
 
 Namespace ManagerProcedureForms
 Public Class CreditorClaimController
-  Inherits BaseRegistryController
+  Inherits RegistryController
 
   Public ClaimGrid As CreditorClaimViewState = Nothing
 

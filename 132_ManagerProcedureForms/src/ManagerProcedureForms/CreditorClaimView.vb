@@ -10,7 +10,7 @@ Imports OBVEVO.Common.ViewUtils
 
 Namespace ManagerProcedureForms
 Public Class CreditorClaimView
-	Inherits c11
+	Inherits BaseContentView
 
 #Region "Fields"
 

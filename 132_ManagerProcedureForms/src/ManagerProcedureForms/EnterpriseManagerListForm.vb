@@ -11,8 +11,8 @@ Partial Public Class EnterpriseManagerListForm
     Public _gridConfig As USettings.GridSettings
     Dim _managers As ManagerDS
     Dim _openNewManager As Boolean = False
-    Private _controller As EnterpriseManagerListController
-    Private _state As EnterpriseManagerListState
+    Private _controller As ManagerListController
+    Private _state As ManagerListViewState
 
     Public Sub New(Optional ByVal openNewManager As Boolean = False)
         MyBase.New()
@@ -32,7 +32,7 @@ Partial Public Class EnterpriseManagerListForm
         End Get
         Set(ByVal value As OBVEVO.UIBase.IController)
             ' A controller of any other type raises InvalidCastException here.
-            _controller = CType(value, EnterpriseManagerListController)
+            _controller = CType(value, ManagerListController)
         End Set
     End Property
 
@@ -42,19 +42,19 @@ Partial Public Class EnterpriseManagerListForm
         End Get
 
         Set(ByVal value As OBVEVO.UIBase.IState)
-            _state = CType(value, EnterpriseManagerListState)
+            _state = CType(value, ManagerListViewState)
         End Set
     End Property
 
     Private Sub FormManagerList_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-        _state = New EnterpriseManagerListState(Me)
+        _state = New ManagerListViewState(Me)
         ManagerList.StartLoading()
 
         SetupGrid()
 
         ' The controller is created after SetupGrid and before Toolbar, because Toolbar reads its
         ' Actions and the columns from _gridConfig.
-        _controller = New EnterpriseManagerListController(Me)
+        _controller = New ManagerListController(Me)
 
         Toolbar()
         LoadData()

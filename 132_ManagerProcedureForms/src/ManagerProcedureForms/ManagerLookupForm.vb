@@ -19,8 +19,8 @@ Namespace ManagerProcedureForms
 Public Class ManagerLookupForm
     Implements IView
 
-    Private lookupController As ManagerLookupController
-    Private lookupState As ManagerLookupState
+    Private lookupController As ManagerPropsController
+    Private lookupState As ManagerState
     Private curControl As Control
     Private managersDS As ManagerDS = Nothing
     Private _gridSettings As GridSettings
@@ -51,8 +51,8 @@ Public Class ManagerLookupForm
             Return Me.lookupController
         End Get
         Set(ByVal Value As IController)
-            ' Any controller other than a ManagerLookupController fails this cast.
-            Me.lookupController = CType(Value, ManagerLookupController)
+            ' Any controller other than a ManagerPropsController fails this cast.
+            Me.lookupController = CType(Value, ManagerPropsController)
         End Set
     End Property
 
@@ -61,7 +61,7 @@ Public Class ManagerLookupForm
             Return Me.lookupState
         End Get
         Set(ByVal Value As IState)
-            Me.lookupState = CType(Value, ManagerLookupState)
+            Me.lookupState = CType(Value, ManagerState)
         End Set
     End Property
 
@@ -82,8 +82,8 @@ Public Class ManagerLookupForm
     Private Sub FormManagerLookup_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The controller and state exist only from Load onward, so ManagerID can only be read
         ' after the form has loaded.
-        Me.lookupController = New ManagerLookupController(Me)
-        Me.lookupState = New ManagerLookupState(Me)
+        Me.lookupController = New ManagerPropsController(Me)
+        Me.lookupState = New ManagerState(Me)
         Me.managersDS = ManagerBO.GetAll(Nothing)
         ' Обрабатываем грид
         Me.InitGridControl()

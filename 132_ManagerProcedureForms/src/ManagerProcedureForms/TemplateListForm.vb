@@ -13,8 +13,8 @@ Namespace ManagerProcedureForms
 Public Class TemplateListForm
     Implements IView
 
-    Private _controller As g12 = Nothing
-    Private _state As H12 = Nothing
+    Private _controller As TemplateController = Nothing
+    Private _state As TemplateState = Nothing
     Private Const FormTitle = "Список шаблонов"
     Private _formSettings As USettings.FormSettings = Nothing
     Private _currentId As Long = -1
@@ -34,8 +34,8 @@ Public Class TemplateListForm
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
         ' Add any initialization after the InitializeComponent() call.
-        _controller = New g12(Me)
-        _state = New H12(Me)
+        _controller = New TemplateController(Me)
+        _state = New TemplateState(Me)
         ' The filter must be set before Load, because LoadData and UpdateTitle read it.
         _state.CurrentFilter = "UserDocumentFilter"
 
@@ -52,8 +52,8 @@ Public Class TemplateListForm
             Return _controller
         End Get
         Set(ByVal value As IController)
-            ' CType throws if the value is not a g12. Nothing is accepted.
-            _controller = CType(value, g12)
+            ' CType throws if the value is not a TemplateController. Nothing is accepted.
+            _controller = CType(value, TemplateController)
         End Set
     End Property
 
@@ -62,8 +62,8 @@ Public Class TemplateListForm
             Return _state
         End Get
         Set(ByVal value As IState)
-            ' CType throws if the value is not an H12. Nothing is accepted.
-            _state = CType(value, H12)
+            ' CType throws if the value is not an TemplateState. Nothing is accepted.
+            _state = CType(value, TemplateState)
         End Set
     End Property
 
@@ -236,9 +236,9 @@ Public Class TemplateListForm
 
         ' The combo box mirrors whichever grouping command the controller has checked.
         If Controller.CheckedCommand("GroupByAction") Then
-            _groupByCombo.SelectedItem = _groupByCombo.Items(g12.vb.B.Command)
+            _groupByCombo.SelectedItem = _groupByCombo.Items(TemplateController.vb.B.Command)
         Else
-            _groupByCombo.SelectedItem = _groupByCombo.Items(g12.vb.a.Command)
+            _groupByCombo.SelectedItem = _groupByCombo.Items(TemplateController.vb.a.Command)
         End If
 
         UpdateTitle()

@@ -16,7 +16,7 @@ Namespace CreditorClaims
     ''' available for the current selection and runs them.
     ''' </summary>
     Public Class RegistryClaimController2
-        Inherits RegistryController2
+        Inherits ManagerProcedureForms.RegistryController
         Private ReadOnly _log As ILog = LogManager.GetLogger(GetType(RegistryClaimController2))
 
         Private innColumnShown As Boolean = False

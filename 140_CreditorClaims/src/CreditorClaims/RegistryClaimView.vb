@@ -60,7 +60,7 @@ Public Class RegistryClaimView
 #Region "Properties"
     Public Overrides Property Controller() As IController
         Get
-            Return RegistryController2.RegistryControllerInstance
+            Return ManagerProcedureForms.RegistryController.RegistryControllerInstance
         End Get
         Set(ByVal value As IController)
             MyBase.Controller = value

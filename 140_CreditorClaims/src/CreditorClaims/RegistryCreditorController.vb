@@ -10,7 +10,7 @@ Namespace CreditorClaims
 ''' </summary>
 ''' <remarks></remarks>
 Public Class RegistryCreditorController
-    Inherits RegistryController2
+    Inherits ManagerProcedureForms.RegistryController
 
     Private ReadOnly logger As log4net.ILog = log4net.LogManager.GetLogger(GetType(RegistryCreditorController))
 

@@ -68,8 +68,8 @@ Public Class SectionCatalog
                                            New ActionSimple(ContactController.ContactMenuActions.SectionByProcedureAction)}
         Me.RegistrySection = New AMASection("Реестр кредиторов", "RegistrySection", "p_registry.png")
         Me.RegistrySection.Images = New SectionImages("Registry")
-        Me.RegistrySection.Actions = New ActionSimple() {New ActionSimple(RegistryController2.RegistryActions.ClaimSectionAction),
-                                           New ActionSimple(RegistryController2.RegistryActions.CreditorSectionAction)}
+        Me.RegistrySection.Actions = New ActionSimple() {New ActionSimple(ManagerProcedureForms.RegistryController.RegistryActions.ClaimSectionAction),
+                                           New ActionSimple(ManagerProcedureForms.RegistryController.RegistryActions.CreditorSectionAction)}
         Me.RegistryBuildingsSection = New AMASectionBuilder("Реестр жилых помещений", "RegistryBuildingsSection", "p_registry.png")
         Me.RegistryBuildingsSection.Images = New SectionImages("RegBuildings")
         Me.RegistryBuildingsSection.Actions = New ActionSimple() {New ActionSimple(RegistryBuildingsController.RegistryActions.ClaimBuildingsSection),
@@ -229,7 +229,7 @@ Public Class SectionCatalog
             Case "Контрагенты"
                 Return ContactController.ContactControllerInstance
             Case "Реестр кредиторов"
-                Return RegistryController2.RegistryControllerInstance
+                Return ManagerProcedureForms.RegistryController.RegistryControllerInstance
             Case "Текущие требования"
                 Return RegistryController.RegistryCurControllerInstance
             Case "Реестр жилых помещений"
