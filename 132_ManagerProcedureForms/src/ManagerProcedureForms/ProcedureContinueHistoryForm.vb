@@ -67,7 +67,7 @@ Public Class ProcedureContinueHistoryForm
         WebBrowser.Navigate(Path.Combine(OBVEVO.WebForms.Helpers.PathHelper.FormsPath, pageMainForm))
     End Sub
 
-    Public Function GetContent() As String Implements IEditable.GetContent
+    Public Function GetContent() As String Implements IManagerProcedureContinueHistory.GetContent
         Return JsonConvert.SerializeObject(ProcedureContinueDates)
     End Function
 
@@ -75,7 +75,7 @@ Public Class ProcedureContinueHistoryForm
     ''' DialogResult is set to OK before Close, so the caller reads OK even when the page closes the
     ''' dialog.
     ''' </summary>
-    Public Sub CloseForm() Implements IEditable.Close
+    Public Sub CloseForm() Implements IManagerProcedureContinueHistory.CloseForm
         Me.DialogResult = DialogResult.OK
         Me.Close()
     End Sub
@@ -102,11 +102,11 @@ Public Class ProcedureContinueHistoryForm
         Return Nothing
     End Function
 
-    Public Function ShowConfirmItemDelete() As Boolean Implements IEditable.ShowConfirmItemDelete
+    Public Function ShowConfirmItemDelete() As Boolean Implements IManagerProcedureContinueHistory.ShowConfirmItemDelete
         Return OBVEVO.Common.Alert.YesNo(Me, "Вы уверены что хотите удалить запись?")
     End Function
 
-    Public Sub SetContent(ByVal value As String) Implements IEditable.SetContent
+    Public Sub SetContent(ByVal value As String) Implements IManagerProcedureContinueHistory.SetContent
         Try
             Me.ProcedureContinueDates = JsonConvert.DeserializeObject(Of IEnumerable(Of ProcedureContinueInfo))(value)
             _procedureContinueDate = GetActualContinueInfoDate()

@@ -53,14 +53,14 @@ Namespace ManagerProcedureForms
             Me.DialogResult = DialogResult.OK
         End Sub
 
-        Public Function GetViewName() As String Implements IWebFormRouter.GetViewName
+        Public Function GetViewName() As String Implements IProcedureRegisterFinishExternal.GetViewName
             Return "finish"
         End Function
 
         ''' <summary>
         ''' The view receives NameForm as a JSON string literal.
         ''' </summary>
-        Public Function GetViewContent() As String Implements IWebFormRouter.GetViewContent
+        Public Function GetViewContent() As String Implements IProcedureRegisterFinishExternal.GetViewContent
             Dim json As New JavaScriptSerializer()
             Return json.Serialize(NameForm)
         End Function

@@ -25,7 +25,7 @@ Namespace ManagerProcedureForms
 
 
         Public Function EditAddress(currentAddress As Address.Address) As Address.Address _
-            Implements IPhysPropsBridge.EditAddress
+            Implements IRelativePropsBridge.EditAddress
 
             Dim addressForm = New OBVEVO.WebForms.AddressForm.FormAddress(currentAddress, Nothing)
             addressForm.Text = "Адрес регистрации"
@@ -37,7 +37,7 @@ Namespace ManagerProcedureForms
             Return currentAddress
         End Function
 
-        Function GetSearchOptions() As String Implements IPhysPropsBridge.GetSearchOptions
+        Function GetSearchOptions() As String Implements IRelativePropsBridge.GetSearchOptions
 
             Dim result As String
 

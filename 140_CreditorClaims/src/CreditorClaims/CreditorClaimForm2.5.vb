@@ -779,15 +779,15 @@ Partial Public Class CreditorClaimForm2 : Inherits System.Windows.Forms.Form
         Return ContactMapper.GetSuggestSettingsJson()
     End Function
 
-    Public Function GetMimelioCounterpartyOptions() As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.IMimelios.GetMimelioCounterpartyOptions
+    Public Function GetMimelioCounterpartyOptions() As String Implements IExternalCreditor.GetMimelioCounterpartyOptions
         Return ContactMapper.GetSearchSettingsJson()
     End Function
 
-    Public Function GetRbnkBankOptions() As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.IRbnk.GetRbnkBankOptions
+    Public Function GetRbnkBankOptions() As String Implements IExternalCreditor.GetRbnkBankOptions
         Return ContactMapper.GetBankSearchSettingsJson()
     End Function
 
-    Public Function GetRbnkBranchOptions() As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.IRbnk.GetRbnkBranchOptions
+    Public Function GetRbnkBranchOptions() As String Implements IExternalCreditor.GetRbnkBranchOptions
         Return ContactMapper.GetFilialSearchSettingsJson()
     End Function
 
@@ -807,12 +807,12 @@ Partial Public Class CreditorClaimForm2 : Inherits System.Windows.Forms.Form
         Return Nothing
     End Function
 
-    Public Function OpenFactAddressForm(json As String) As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.ICommon.OpenFactAddressForm
+    Public Function OpenFactAddressForm(json As String) As String Implements IExternalCreditor.OpenFactAddressForm
         Dim address As Address = JsonConvert.DeserializeObject(Of Address)(json)
         Return ShowAddressDialog(address, False)
     End Function
 
-    Public Function OpenPostAddressForm(json As String) As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.ICommon.OpenPostAddressForm
+    Public Function OpenPostAddressForm(json As String) As String Implements IExternalCreditor.OpenPostAddressForm
         Dim address As Address = JsonConvert.DeserializeObject(Of Address)(json)
         Return ShowAddressDialog(address, True)
     End Function

@@ -1086,11 +1086,11 @@ Partial Public Class CreditorsNotificationForm
     End Sub
 
 
-    Public Function ValidatePath(ByVal eEfrsbSetting As String) As Boolean Implements Interfaces.BrowsersExternal.ICommonFolder.ValidatePath
+    Public Function ValidatePath(ByVal eEfrsbSetting As String) As Boolean Implements IPdfForm.ValidatePath
         Return IO.Directory.Exists(eEfrsbSetting)
     End Function
 
-    Public Sub OpenFolder(ByVal eEfrsbSetting As String) Implements Interfaces.BrowsersExternal.ICommonFolder.OpenFolder
+    Public Sub OpenFolder(ByVal eEfrsbSetting As String) Implements IPdfForm.OpenFolder
         OpenDirectory(eEfrsbSetting)
     End Sub
 
@@ -1103,7 +1103,7 @@ Partial Public Class CreditorsNotificationForm
         Process.Start(New ProcessStartInfo With {.FileName = Path.GetFullPath(folderPath), .UseShellExecute = True})
     End Sub
 
-    Public Function AskAndCreateDirectory(ByVal eEfrsbSetting As String) As String Implements Interfaces.BrowsersExternal.ICommonFolder.AskAndCreateDirectory
+    Public Function AskAndCreateDirectory(ByVal eEfrsbSetting As String) As String Implements IPdfForm.AskAndCreateDirectory
         Dim result As String
         If Alert.OkCancel(Me, $"Папки с названием {IO.Path.GetDirectoryName(eEfrsbSetting)} не существует. Создать и продолжить?") Then
             Try

@@ -129,7 +129,7 @@ Public Class DataExchangeForm
 #End Region
 
 #Region "IExternalDataExchange"
-	Public Function OpenSite(ByVal supportLink As String) As String Implements IExternalCommon.OpenSite
+	Public Function OpenSite(ByVal supportLink As String) As String Implements IExternalDataExchange.OpenSite
 		Dim jsonSerializer = New JavaScriptSerializer()
 		Dim exceptionMessage As String = String.Empty
 		' Errors are returned to the page as a ResultOrError with the message rather than thrown
@@ -147,7 +147,7 @@ Public Class DataExchangeForm
 	End Function
 
 
-	Public Sub OpenSupportLink(ByVal supportLink As String) Implements IExternalCommon.OpenSupportLink
+	Public Sub OpenSupportLink(ByVal supportLink As String) Implements IExternalDataExchange.OpenSupportLink
 		Try
 			Dim articleId As Integer = 0
 			' supportLink must be a numeric article id. Anything else is logged and nothing is
@@ -166,18 +166,18 @@ Public Class DataExchangeForm
 	End Sub
 
 
-	Public Function GetSupportIsActive() As Boolean Implements IExternalCommon.GetSupportIsActive
+	Public Function GetSupportIsActive() As Boolean Implements IExternalDataExchange.GetSupportIsActive
 		WorkspaceState.InitializeLicense()
 		' Only dates are compared, so support counts as active through the whole last day. The
 		' licence is re-read on every call.
 		Return WorkspaceState.MaxSupportDate.Date >= DateTime.Now.Date
 	End Function
 
-	Public Function GetIsTrial() As Boolean Implements IExternalCommon.GetIsTrial
+	Public Function GetIsTrial() As Boolean Implements IExternalDataExchange.GetIsTrial
 		Return Launcher.Host.IsTrial
 	End Function
 
-	Public Sub ShowActivateSupportForm() Implements IExternalCommon.ShowActivateSupportForm
+	Public Sub ShowActivateSupportForm() Implements IExternalDataExchange.ShowActivateSupportForm
 		LicenseManager.OpenDordadorSite()
 		' The licence is re-read and the page reloaded so that it shows the support state after
 		' activation.
@@ -186,7 +186,7 @@ Public Class DataExchangeForm
 		SetContextMenuItemForInputElement()
 	End Sub
 
-	Public Sub MailToSupport() Implements IExternalCommon.MailToSupport
+	Public Sub MailToSupport() Implements IExternalDataExchange.MailToSupport
 		Process.Start("mailto:" + OBVEVO.Common.Settings.Instance.SupportEmail)
 	End Sub
 
@@ -837,23 +837,23 @@ Public Class DataExchangeForm
 
 
 #Region "IExternalAnalytics"
-	Public Sub OnSaveBackgroundSettings() Implements IExternalAnalytics.OnSaveBackgroundSettings
+	Public Sub OnSaveBackgroundSettings() Implements IExternalDataExchange.OnSaveBackgroundSettings
 		' Сохранение настроек фоновых действий.
 		SendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SettingsBackgroundActions)
 	End Sub
 
-	Public Sub OnSaveSyncPhotoPath() Implements IExternalAnalytics.OnSaveSyncPhotoPath
+	Public Sub OnSaveSyncPhotoPath() Implements IExternalDataExchange.OnSaveSyncPhotoPath
 		SendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SyncPhotoPath)
 	End Sub
 
 	''' <summary>
 	''' Обработчик проставления галки "Передавать ключевые моменты участникам торгов".
 	''' </summary>
-	Public Sub OnSendKmForBiddingChecked() Implements IExternalAnalytics.OnSendKmForBiddingChecked
+	Public Sub OnSendKmForBiddingChecked() Implements IExternalDataExchange.OnSendKmForBiddingChecked
 		SendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SendKmForBidding)
 	End Sub
 
-	Public Sub OnGaltenorTabEnterFirstTime() Implements IExternalAnalytics.OnGaltenorTabEnterFirstTime
+	Public Sub OnGaltenorTabEnterFirstTime() Implements IExternalDataExchange.OnGaltenorTabEnterFirstTime
 		SendStatisticToDatamart(Interop.Datamart.DMStatisticSections.GalteNorProfile) 'DM 478
 	End Sub
 

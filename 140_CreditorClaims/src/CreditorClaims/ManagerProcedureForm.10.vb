@@ -101,7 +101,7 @@ Partial Public Class ManagerProcedureForm
     ''' <summary>
     ''' Dialogs opened for the pages use this form as their owner.
     ''' </summary>
-    Public Function GetFormAsOwner() As IWin32Window Implements OBVEVO.WebForms.Interfaces.IExternalForm.GetFormAsOwner
+    Public Function GetFormAsOwner() As IWin32Window Implements OBVEVO.WebForms.Interfaces.IManagerProcedureForm.GetFormAsOwner
         Return Me
     End Function
 

@@ -266,7 +266,7 @@ Partial Public Class PacketRequestForm
         Close()
     End Sub
 
-    Public Sub LogDebug(ByVal [error] As String) Implements IExternalBrowser.LogDebug
+    Public Sub LogDebug(ByVal [error] As String) Implements IExternalPacketRequest.LogDebug
 
     End Sub
 
@@ -1986,7 +1986,7 @@ Partial Public Class PacketRequestForm
         End Try
     End Sub
 
-    Public Sub AlertInfo(info As String) Implements IExternalBrowser.AlertInfo
+    Public Sub AlertInfo(info As String) Implements IExternalPacketRequest.AlertInfo
         Alert.Info(Me, info)
     End Sub
 
@@ -2019,11 +2019,11 @@ Partial Public Class PacketRequestForm
         Return _regulationContactsBO.GetContactListByDebtorByType(_deptor_id, contactType)
     End Function
 
-    Public Function GetKO(queryText As String) As String Implements IExternalBrowser.GetKO
+    Public Function GetKO(queryText As String) As String Implements IExternalPacketRequest.GetKO
         Return _regulationContactsBO.GetRegulationContactFromMimelio(queryText)
     End Function
 
-    Public Function GetKOByType(queryText As String, contactType As String) As String Implements IExternalBrowser.GetKOByType
+    Public Function GetKOByType(queryText As String, contactType As String) As String Implements IExternalPacketRequest.GetKOByType
         Return _regulationContactsBO.GetRegulationContactByTypeFromMimelio(queryText, contactType)
     End Function
 

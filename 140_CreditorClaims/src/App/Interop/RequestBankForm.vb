@@ -121,7 +121,7 @@ Public Class RequestBankForm
     End Function
 
     Public Sub LogDebug(logMessage As String) _
-        Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.IExternalController.LogDebug
+        Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.LogDebug
 
         log.DebugFormat("js-debug: {0}", logMessage)
     End Sub
@@ -900,13 +900,13 @@ Public Class RequestBankForm
     End Sub
 
     Public Sub MailToSupport() Implements _
-        OBVEVO.WebForms.Interfaces _
-        .IExternalLogic.MailToSupport
+        OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures _
+        .IExternalPacketRequestBank.MailToSupport
         Process.Start("mailto:" + OBVEVO.Common.Settings.Instance.SupportEmail)
     End Sub
 
     Public Sub ShowActivateSupport() Implements _
-        OBVEVO.WebForms.Interfaces.IExternalController.ShowActivateSupport
+        OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.ShowActivateSupport
         CreditorClaims.LicenseManager.OpenDordadorSite()
     End Sub
 
