@@ -256,7 +256,7 @@ Namespace Accounting
             Return res
         End Function
 
-        Public Sub DoSendStatistic(text As String)
+        Public Sub DoSendStatistic(text As String) Implements OBVEVO.Domain.Interfaces.IDataMartStatistic.DoSendStatistic
             App.Analytics.CardIndex.DataMartStatisticSender.SendStatisticBySection(text)
         End Sub
 #End Region

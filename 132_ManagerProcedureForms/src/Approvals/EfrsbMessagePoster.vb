@@ -96,11 +96,11 @@ Public Class EfrsbMessagePoster
     End Sub
 
 
-    Public Sub SetOwner(ByVal tSpouseFolder As System.Windows.Forms.IWin32Window)
+    Public Sub SetOwner(ByVal tSpouseFolder As System.Windows.Forms.IWin32Window) Implements IEfrsbPostMessage.SetOwner
         owner = tSpouseFolder
     End Sub
 
-    Public Overridable Sub DoPostDemandMessage()
+    Public Overridable Sub DoPostDemandMessage() Implements IEfrsbPostMessage.DoPostDemandMessage
         ' Posting happens only when a dataset is set and holds at least one claim. Otherwise
         ' nothing is sent and nothing is reported.
         If BridgeCreditorRegistryDS IsNot Nothing AndAlso BridgeCreditorRegistryDS.CreditorClaim.Any() Then
@@ -108,13 +108,13 @@ Public Class EfrsbMessagePoster
         End If
     End Sub
 
-    Public Sub DoPostInclusionClaimMessage()
+    Public Sub DoPostInclusionClaimMessage() Implements IEfrsbPostMessage.DoPostInclusionClaimMessage
         If BridgeCreditorRegistryDS IsNot Nothing AndAlso BridgeCreditorRegistryDS.CreditorClaim.Any() Then
             OBVEVO.Interop.Elrolor.PostInclusionClaimMessage(GetManProcRow.manproc_id, BridgeCreditorRegistryDS, GetOwner)
         End If
     End Sub
 
-    Public Sub DoSendStatisticToDatamart(ByVal reditorClaim As Integer)
+    Public Sub DoSendStatisticToDatamart(ByVal reditorClaim As Integer) Implements IEfrsbPostMessage.DoSendStatisticToDatamart
         ' Only these three sections are forwarded to the controller. Any other value is ignored.
         Select Case reditorClaim
             Case Interop.Datamart.DMStatisticSections.CreditorClaim,
@@ -127,7 +127,7 @@ Public Class EfrsbMessagePoster
     End Sub
 
 
-    Public Sub OpenInstruction(ByVal reditorClaim As Integer)
+    Public Sub OpenInstruction(ByVal reditorClaim As Integer) Implements IEfrsbPostMessage.OpenInstruction
         ' Zero picks the creditor meetings section by default.
         If reditorClaim = 0 Then
             reditorClaim = Interop.Instruction.InstructionSectionType.MeetingsOfCreditors
@@ -136,12 +136,12 @@ Public Class EfrsbMessagePoster
         Process.Start(Interop.Instruction.InstructionUrlHelper.GetUrl(reditorClaim))
     End Sub
 
-    Public Sub DoServiceFedresursArbitralDecree()
+    Public Sub DoServiceFedresursArbitralDecree() Implements IEfrsbPostMessage.DoServiceFedresursArbitralDecree
         GetController.PrepareFedresursMessage(String.Empty, ManProcId, FormDataAboutMessageEfrsbSetting, GetOwner)
     End Sub
 
 
-    Public Sub DoCommAssemblyMessage()
+    Public Sub DoCommAssemblyMessage() Implements IEfrsbPostMessage.DoCommAssemblyMessage
         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.CommAssemblyMessage(GetAssemblyAdapter, GetManProcRow.manager_id, GetAmaState.ProcedureID, GetAmaState.DebtorID, GetOwner, GetOwner)
     End Sub
 
@@ -150,51 +150,51 @@ Public Class EfrsbMessagePoster
     ''' Unlike the other meeting messages, this one passes the main form as the first window
     ''' argument instead of the owner.
     ''' </summary>
-    Public Sub DoWorkerAssemblyMessage()
+    Public Sub DoWorkerAssemblyMessage() Implements IEfrsbPostMessage.DoWorkerAssemblyMessage
         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.WorkerAssemblyMessage(GetAssemblyAdapter, GetManProcRow.manager_id, GetAmaState.ProcedureID, GetAmaState.DebtorID, GetAmaState.MainForm, GetOwner)
     End Sub
 
 
-    Public Sub DoBuilderAssemblyMessage()
+    Public Sub DoBuilderAssemblyMessage() Implements IEfrsbPostMessage.DoBuilderAssemblyMessage
         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.BuilderAssemblyMessage(GetAssemblyAdapter, GetManProcRow.manager_id, GetAmaState.ProcedureID, GetAmaState.DebtorID, GetOwner, GetOwner)
     End Sub
 
-    Public Sub DoAssemblyMessage()
+    Public Sub DoAssemblyMessage() Implements IEfrsbPostMessage.DoAssemblyMessage
         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.AssemblyMessage2(GetAssemblyAdapter, GetManProcRow.manager_id, GetAmaState.ProcedureID, GetAmaState.DebtorID, GetOwner, GetOwner)
     End Sub
 
-    Public Sub DoCommAssemblyResultMessage()
+    Public Sub DoCommAssemblyResultMessage() Implements IEfrsbPostMessage.DoCommAssemblyResultMessage
         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.CommAssemblyResultMessage(GetAssemblyAdapter, GetManProcRow.manager_id, GetAmaState.ProcedureID, GetAmaState.DebtorID, GetOwner, GetOwner)
     End Sub
 
 
-    Public Sub DoWorkerAssemblyResultMessage()
+    Public Sub DoWorkerAssemblyResultMessage() Implements IEfrsbPostMessage.DoWorkerAssemblyResultMessage
         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.WorkerAssemblyResultMessage(GetAssemblyAdapter, GetManProcRow.manager_id, GetAmaState.ProcedureID, GetAmaState.DebtorID, GetOwner, GetOwner)
     End Sub
 
 
-    Public Sub DoBuilderAssemblyResultMessage()
+    Public Sub DoBuilderAssemblyResultMessage() Implements IEfrsbPostMessage.DoBuilderAssemblyResultMessage
         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.BuilderAssemblyResultMessage(GetAssemblyAdapter, GetManProcRow.manager_id, GetAmaState.ProcedureID, GetAmaState.DebtorID, GetOwner, GetOwner)
     End Sub
 
 
-    Public Sub DoAssemlbyResultMessage()
+    Public Sub DoAssemlbyResultMessage() Implements IEfrsbPostMessage.DoAssemlbyResultMessage
         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.AssemlbyResultMessage2(GetAssemblyAdapter, GetManProcRow.manager_id, GetAmaState.ProcedureID, GetAmaState.DebtorID, GetOwner, GetOwner)
     End Sub
 
-    Public Sub DoServiceElrolorCompletionOfProcedures()
+    Public Sub DoServiceElrolorCompletionOfProcedures() Implements IEfrsbPostMessage.DoServiceElrolorCompletionOfProcedures
         GetController.SendProcedureCompletionMessage()
     End Sub
 
 
-    Public Sub DoServiceElrolorOnTerminationOfProceedings()
+    Public Sub DoServiceElrolorOnTerminationOfProceedings() Implements IEfrsbPostMessage.DoServiceElrolorOnTerminationOfProceedings
         GetController.SendTerminationOfProceedings()
     End Sub
 
     ''' <summary>
     ''' Получить сообщение из Эфира по номеру
     ''' </summary>
-    Public Function GetInfoByEfrsbMessageNumber(ByVal reditorClaim As String) As OBVEVO.Domain.Efrsb.EfrsbMessageRowClientInfo
+    Public Function GetInfoByEfrsbMessageNumber(ByVal reditorClaim As String) As OBVEVO.Domain.Efrsb.EfrsbMessageRowClientInfo Implements IEfrsbPostMessage.GetInfoByEfrsbMessageNumber
         ' base_url is shared, so every Client sees it. It is reassigned on each call so that a
         ' changed setting applies to the next request.
         Interop.Elrolor.Clients.Client.base_url = OBVEVO.Common.Settings.Instance.BaseEfrsbUrl

@@ -168,7 +168,7 @@ Namespace BackgroundTasks
             Return "srequestbank"
         End Function
 
-        Public Sub LogDebug(message As String)
+        Public Sub LogDebug(message As String) Implements IExternalPacketRequestBank.LogDebug
             ' The prefix separates messages coming from the page script from the form's own log
             ' entries.
             myLog.DebugFormat("js-debug: {0}", message)
@@ -794,7 +794,7 @@ Namespace BackgroundTasks
         End Function
 
 
-        Public Function GetMajorBanks() As String
+        Public Function GetMajorBanks() As String Implements IExternalPacketRequestBank.GetMajorBanks
             ' The bank list is refreshed only while the support period has not expired. After that
             ' the stored list is served as is.
             If WorkspaceState.MaxSupportDate >= Date.Now Then
@@ -804,7 +804,7 @@ Namespace BackgroundTasks
             Return majorBanksJson
         End Function
 
-        Public Function FindBank(ByVal query As String) As String
+        Public Function FindBank(ByVal query As String) As String Implements IExternalPacketRequestBank.FindBank
             Dim contact = ContactBO.FindBankByString(query, True).Contact
             Dim serializedData = contact.Select(
                 Function(dr) MajorBankHelper.GetBankModel(dr))
@@ -812,17 +812,17 @@ Namespace BackgroundTasks
             Return searchResult
         End Function
 
-        Public Function FindRbnkBank(ByVal query As String) As String
+        Public Function FindRbnkBank(ByVal query As String) As String Implements IExternalPacketRequestBank.FindRbnkBank
             Dim banks = majorBankService.FindBankByQuery(query, True)
             Dim serializedData = JsonConvert.SerializeObject(banks)
             Return serializedData
         End Function
 
-        Public Function GetBankMimelioOptions() As String
+        Public Function GetBankMimelioOptions() As String Implements IExternalPacketRequestBank.GetBankMimelioOptions
             Return CreditorMapper.GetBankCompanySettingsJson()
         End Function
 
-        Public Function OpenSite(ByVal url As String) As String
+        Public Function OpenSite(ByVal url As String) As String Implements IExternalPacketRequestBank.OpenSite
             Dim ser = New JavaScriptSerializer()
             Dim errText As String = String.Empty
             Try
@@ -845,19 +845,19 @@ Namespace BackgroundTasks
             End Try
         End Sub
 
-        Public Sub MailToSupport()
+        Public Sub MailToSupport() Implements IExternalPacketRequestBank.MailToSupport
             Process.Start("mailto:" & Settings.Instance.SupportEmail)
         End Sub
 
-        Public Sub ShowActivateSupport()
+        Public Sub ShowActivateSupport() Implements IExternalPacketRequestBank.ShowActivateSupport
             LicenseManager3.OpenDordadorBuyPage()
         End Sub
 
-        Public Function GetIsTrial() As Boolean
+        Public Function GetIsTrial() As Boolean Implements IExternalPacketRequestBank.GetIsTrial
             Return LicenseInfo2.Current.IsTrial
         End Function
 
-        Public Sub AlertInfo(ByVal message As String)
+        Public Sub AlertInfo(ByVal message As String) Implements IExternalPacketRequestBank.AlertInfo
             Alert.Info(Me, message)
         End Sub
 

@@ -1077,7 +1077,7 @@ Namespace BackgroundTasks
         ''' <summary>
         ''' Пользуется ли план, лицензией с одним должником
         ''' </summary>
-        Public Function IsOneDebtorLicense() As Boolean
+        Public Function IsOneDebtorLicense() As Boolean Implements ISchedullerExternal.IsOneDebtorLicense
             ' False when no license is loaded.
             Return (Not LicenseManager2.CurrentLicense Is Nothing) AndAlso LicenseManager2.CurrentLicense.debtors_count = 1
         End Function

@@ -42,13 +42,13 @@ Public Class AccountGroupPropsForm
     End Sub
     Public Property AccountGroupInfo As AccountGroupInfo Implements IAccountGroupProps.AccountGroupInfo
 
-    Public Sub OkForm(accountGroupInfoJson As String)
+    Public Sub OkForm(accountGroupInfoJson As String) Implements IAccountGroupProps.OkForm
         Me.AccountGroupInfo = JsonConvert.DeserializeObject(Of AccountGroupInfo)(accountGroupInfoJson)
         ' Setting DialogResult on a modal form closes it; the caller reads AccountGroupInfo
         ' afterwards.
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
-    Public Sub CloseForm()
+    Public Sub CloseForm() Implements IAccountGroupProps.CloseForm
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
     End Sub
 

@@ -277,7 +277,7 @@ Partial Public Class CreditorsNotificationForm
 
 #Region "IExternalCreditorsNotification implementation"
 
-    Public Sub AddToMailOut(ByVal data As String)
+    Public Sub AddToMailOut(ByVal data As String) Implements IExternalPacketCreditorsNotification.AddToMailOut
         Dim model = JsonConvert.DeserializeObject(Of PacketRequestMailOutModel)(data)
         _mailOutCreator.CreateRecipientMailOuts(model.Recipients, True, False, String.Empty, PartyKind.CreditorsNotification,
                      model.MeasureReportType, Nothing, Nothing)
@@ -1033,7 +1033,7 @@ Partial Public Class CreditorsNotificationForm
         Return newPath
     End Function
 
-    Public Sub OpenProcedureDocCopy()
+    Public Sub OpenProcedureDocCopy() Implements IExternalPacketCreditorsNotification.OpenProcedureDocCopy
         Dim manProcRow =
                 OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure.FirstOrDefault()
         If IsNothing(manProcRow) Then

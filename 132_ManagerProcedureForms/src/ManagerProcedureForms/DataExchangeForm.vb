@@ -750,7 +750,7 @@ Namespace ManagerProcedureForms
 
 #End Region
 
-        Public Function IsOneDebtorLicense() As Boolean
+        Public Function IsOneDebtorLicense() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.IsOneDebtorLicense
             Return LicenseManager2.CurrentLicense IsNot Nothing AndAlso LicenseManager2.CurrentLicense.debtors_count = 1
         End Function
 

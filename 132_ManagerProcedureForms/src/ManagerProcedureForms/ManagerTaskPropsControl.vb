@@ -66,7 +66,7 @@ Namespace ManagerProcedureForms
             wbTaskProps.IsWebBrowserContextMenuEnabled = False
         End Sub
 
-        Public Function GetSroJson() As String
+        Public Function GetSroJson() As String Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.GetSroJson
             Dim lst = OBVEVO.Analytics.API.ContactAPI.Instance.GetSROList()
 
             For Each item In lst
@@ -82,7 +82,7 @@ Namespace ManagerProcedureForms
         ''' unchanged. When a quote is present, only the text before the first quote is declined and
         ''' the quoted part is appended as is. A straight quote is checked before «.
         ''' </summary>
-        Public Function GetSroNameToPadezh(text As String) As String
+        Public Function GetSroNameToPadezh(text As String) As String Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.GetSroNameToPadezh
             Dim padezhValue As OBVEVO.Domain.Declension.Padezh = OBVEVO.Domain.Declension.Padezh.Именительный
             Dim temp As String = String.Empty
             If text.StartsWith("Ассоциация") OrElse text.StartsWith("Союз") Then
@@ -108,7 +108,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' The short date format follows the current culture.
         ''' </summary>
-        Public Function GetDateTimeNow() As String
+        Public Function GetDateTimeNow() As String Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.GetDateTimeNow
             Return DateTime.Now.ToShortDateString()
         End Function
 
@@ -116,7 +116,7 @@ Namespace ManagerProcedureForms
         ''' Сохраняем дату приема заявления в БД
         ''' </summary>
         ''' <param name="sonDoc"></param>
-        Public Sub SaveDateAcceptanceApp(sonDoc As String)
+        Public Sub SaveDateAcceptanceApp(sonDoc As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.SaveDateAcceptanceApp
 
             Dim managerProcedure As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(_manProcId)
 
@@ -130,7 +130,7 @@ Namespace ManagerProcedureForms
         ''' first, then a document matching the start date. A missing or unreadable path ends with a
         ''' warning.
         ''' </summary>
-        Public Sub OpenProcedureDocCopy()
+        Public Sub OpenProcedureDocCopy() Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.OpenProcedureDocCopy
             Dim manProcRow = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
             If Not manProcRow.Isprocedure_startNull Then
                 Dim dateStart = manProcRow.procedure_start
@@ -168,15 +168,15 @@ Namespace ManagerProcedureForms
             wbTaskProps.Navigate(OBVEVO.WebForms.Helpers.PathHelper.ManagerTaskPropsHtmlPath)
         End Sub
 
-        Public Sub LogError(message As String)
+        Public Sub LogError(message As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.LogError
             _logger.ErrorFormat("{0}", message)
         End Sub
 
-        Public Sub LogDebug(message As String)
+        Public Sub LogDebug(message As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.LogDebug
             _logger.DebugFormat("{0}", message)
         End Sub
 
-        Public Sub DoUpdateManagerTasks()
+        Public Sub DoUpdateManagerTasks() Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.DoUpdateManagerTasks
             AMAState.MainForm.RefreshCourtContent("")
         End Sub
 
@@ -185,7 +185,7 @@ Namespace ManagerProcedureForms
         ''' банк" row dated today, and a read failure is logged while the row is still created with
         ''' the fields read so far.
         ''' </summary>
-        Public Sub AddBankToMailOut(arg As String)
+        Public Sub AddBankToMailOut(arg As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.AddBankToMailOut
             Try
                 Dim manProcId As Guid = _manProcId
                 Dim obj = DirectCast(New System.Web.Script.Serialization.JavaScriptSerializer().DeserializeObject(arg), Object())
@@ -284,7 +284,7 @@ Namespace ManagerProcedureForms
         ''' A null or whitespace-only mask gives an empty string; any other mask is returned
         ''' untrimmed.
         ''' </summary>
-        Public Function GetMaskMailOut() As String
+        Public Function GetMaskMailOut() As String Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.GetMaskMailOut
             Try
                 Dim manProcRow = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
                 If manProcRow.Ismask_mail_outNull OrElse String.IsNullOrEmpty(manProcRow.mask_mail_out.Trim()) Then
@@ -300,7 +300,7 @@ Namespace ManagerProcedureForms
         ''' Prints synchronously on the UI thread. The temp name gets UTC ticks for uniqueness, and
         ''' invalid path characters in the debtor name become "_".
         ''' </summary>
-        Public Sub PrintBank(_bankCardNums As String)
+        Public Sub PrintBank(_bankCardNums As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.PrintBank
             Dim docName = "Пакет_запросов_в_банк_для_" & PathHelper2.ReplaceInvalidChars(_deptorName, "_"c) & "_" & DateTime.UtcNow.Ticks.ToString
             Dim FilePath = System.IO.Path.Combine(System.IO.Path.GetTempPath(), String.Format("{0}.html", docName))
             Using writer As New StreamWriter(FilePath, False, System.Text.Encoding.UTF8)
@@ -324,7 +324,7 @@ Namespace ManagerProcedureForms
         ''' ["a","b"] gives "a_b_". Parse or analytics errors are swallowed, and Finally always
         ''' starts the print.
         ''' </summary>
-        Public Sub PrintRequestArgs(getJson As String, _bankCardNums As String)
+        Public Sub PrintRequestArgs(getJson As String, _bankCardNums As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.PrintRequestArgs
             Try
                 Dim list = New System.Web.Script.Serialization.JavaScriptSerializer().Deserialize(Of String())(getJson)
                 If list IsNot Nothing And list.Length > 0 Then
@@ -379,7 +379,7 @@ Namespace ManagerProcedureForms
         ''' Получаем номер последнего исходящего
         ''' </summary>
         ''' <returns></returns>
-        Public Function GetLastMailOutNumber() As String
+        Public Function GetLastMailOutNumber() As String Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.GetLastMailOutNumber
             Try
                 Dim manProcId As Guid = _manProcId
                 Dim timeProvider As ITimeProvider = New SimpleTimeProvider()
@@ -397,7 +397,7 @@ Namespace ManagerProcedureForms
         ''' arg is a JSON array of objects with the keys senderName, shortSenderName, address,
         ''' mailOutNumber and title. Each element becomes one mail-out row dated today.
         ''' </summary>
-        Public Sub AddToMailOut(arg As String)
+        Public Sub AddToMailOut(arg As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.AddToMailOut
             Try
                 Dim manProcId As Guid = _manProcId
                 Me.Cursor = Cursors.WaitCursor

@@ -310,11 +310,11 @@ Partial Public Class PacketRequestForm
     Public Sub LogDebug(sonDoc As String) Implements IExternalPacketRequest.LogDebug
     End Sub
 
-    Public Function GetViewName() As String
+    Public Function GetViewName() As String Implements IExternalPacketRequest.GetViewName
         Return "SRequest"
     End Function
 
-    Public Sub OpenProcedureDocCopy()
+    Public Sub OpenProcedureDocCopy() Implements IExternalPacketRequest.OpenProcedureDocCopy
         Dim procRow As ManagerProcedureRow = ManagerProcedureBO.GetByManProcId(_requestLink).ManagerProcedure(0)
         If Not procRow.Isprocedure_startNull Then
             Dim date1 = procRow.assigned_manager_date
@@ -345,7 +345,7 @@ Partial Public Class PacketRequestForm
         Return JsonConvert.SerializeObject(InitializationReportFileds())
     End Function
 
-    Public Function LoadPacketRequestForm() As String
+    Public Function LoadPacketRequestForm() As String Implements IExternalPacketRequest.LoadPacketRequestForm
         Dim packetFormFilePath As String
         packetFormFilePath = OBVEVO.WebForms.Helpers.PathHelper.PacketRequestHtmlPath
         Dim str As String
@@ -1228,7 +1228,7 @@ Partial Public Class PacketRequestForm
 
     End Function
 
-    Public Function GetSroJson() As String
+    Public Function GetSroJson() As String Implements IExternalPacketRequest.GetSroJson
         Dim res = ContactAPI.Instance.GetSROList()
         For Each sro As IDictionary(Of String, Object) In res
             ' Both spellings of the partnership form are shortened to "НП". The VB Replace
@@ -1239,7 +1239,7 @@ Partial Public Class PacketRequestForm
 
     End Function
 
-    Public Function GetSroNameToPadezh(sonDoc As String) As String
+    Public Function GetSroNameToPadezh(sonDoc As String) As String Implements IExternalPacketRequest.GetSroNameToPadezh
         ' The target case is the nominative.
         Dim targetCase = Padezh.Именительный
         Dim res As String = String.Empty
@@ -1270,7 +1270,7 @@ Partial Public Class PacketRequestForm
         Return CreditorMapper.SerializeContacts(ContactBO.GetNotPhysical(Guid.Empty))
     End Function
 
-    Public Function SearchContacts(tSpouseFolder As String, Optional onByConfig As Boolean = False) As String
+    Public Function SearchContacts(tSpouseFolder As String, Optional onByConfig As Boolean = False) As String Implements IExternalPacketRequest.SearchContacts
         Return CreditorMapper.FindContactJson(tSpouseFolder, onByConfig)
     End Function
 

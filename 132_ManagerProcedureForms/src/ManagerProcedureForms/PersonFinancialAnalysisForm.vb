@@ -59,7 +59,7 @@ Public Class PersonFinancialAnalysisForm
     ''' Page script calls this for its initial data. As a side effect it caches m_livingWageDeptor,
     ''' which GetLivingWageAfterChangeWorkerCategory relies on, so this must run first.
     ''' </summary>
-    Public Function GetFAPersonParamsExternal() As String
+    Public Function GetFAPersonParamsExternal() As String Implements IExternalPersonParamsFinanaliz.GetFAPersonParamsExternal
         Dim dsDeptor As DeptorDS = BO.DeptorBO.GetById(m_DeptorId)
         Dim dtrDeptor As DeptorDS.DeptorRow = dsDeptor.Deptor(0)
         ' Missing name parts are passed as empty strings.
@@ -178,7 +178,7 @@ Public Class PersonFinancialAnalysisForm
     ''' as text, for example "1" gives pensioner_sum. Non-numeric text makes CType throw. Any other
     ''' number returns an empty string.
     ''' </summary>
-    Public Function GetLivingWageAfterChangeWorkerCategory(assport As String) As String
+    Public Function GetLivingWageAfterChangeWorkerCategory(assport As String) As String Implements IExternalPersonParamsFinanaliz.GetLivingWageAfterChangeWorkerCategory
         Dim livingWage As String = String.Empty
         If (m_livingWageDeptor <> String.Empty) Then
             Dim values As Dictionary(Of String, Object) = New JavaScriptSerializer().Deserialize(Of Dictionary(Of String, Object))(m_livingWageDeptor)
@@ -195,7 +195,7 @@ Public Class PersonFinancialAnalysisForm
         Return livingWage
     End Function
 
-    Public Sub OnCheckNotIncludedReport()
+    Public Sub OnCheckNotIncludedReport() Implements IExternalPersonParamsFinanaliz.OnCheckNotIncludedReport
         CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Datamart.DMStatisticSections.Создание_ПФА_по_упрощенной_схеме_Финанализ_Неучтенные_отчеты, Nothing)
     End Sub
 

@@ -600,7 +600,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Malformed JSON returns False, the same answer as when a procedure already exists.
         ''' </summary>
-        Public Function CheckProcedureForDebtor(procedureInfo As String) As Boolean        'Проверка процедуры на существование (сравниваем процедуры, а не дела по должнику)
+        Public Function CheckProcedureForDebtor(procedureInfo As String) As Boolean Implements IExternalCreateProcedure.CheckProcedureForDebtor 'Проверка процедуры на существование (сравниваем процедуры, а не дела по должнику)
             Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
             Dim courtProc As CourtProcedureInfo = Nothing
 
@@ -657,27 +657,27 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Marks the exit as Cancel, so the caller treats it as no registration.
         ''' </summary>
-        Public Overrides Sub CloseForm()
+        Public Overrides Sub CloseForm() Implements IExternalCreateProcedure.CloseForm
             DialogResult = DialogResult.Cancel
             _exitAction = RegistrationChoice.Cancel
         End Sub
 
-        Public Function GetViewName() As String
+        Public Function GetViewName() As String Implements IExternalCreateProcedure.GetViewName
             Return "SProcedures"
         End Function
 
-        Public Function GetViewContent() As String
+        Public Function GetViewContent() As String Implements IExternalCreateProcedure.GetViewContent
             Return "{}"
         End Function
 
-        Public Function IsEnterprise() As Boolean
+        Public Function IsEnterprise() As Boolean Implements IExternalCreateProcedure.IsEnterprise
             Return False
         End Function
 
         ''' <summary>
         ''' Ignore plus StandartForm tells the caller to continue with the standard creation form.
         ''' </summary>
-        Public Sub StandartProcedureCreate()
+        Public Sub StandartProcedureCreate() Implements IExternalCreateProcedure.StandartProcedureCreate
             _exitAction = RegistrationChoice.StandartForm
             DialogResult = DialogResult.Ignore
             Close()
@@ -691,7 +691,7 @@ Namespace ManagerProcedureForms
             End Try
         End Sub
 
-        Public Sub ShowAndMovePDF()
+        Public Sub ShowAndMovePDF() Implements IExternalCreateProcedure.ShowAndMovePDF
             ' Centres the form in the left half of the primary screen's working area. For example,
             ' width 1920 and form width 634 give Left = (960 - 634) / 2 = 163.
             Me.Left = ((Screen.PrimaryScreen.WorkingArea.Width / 2) - Me.Width) / 2
@@ -708,7 +708,7 @@ Namespace ManagerProcedureForms
         End Sub
 
 
-        Public Function GetCurrentManager() As String
+        Public Function GetCurrentManager() As String Implements IExternalCreateProcedure.GetCurrentManager
             Dim managerId = _managerId
             Dim nameManager As String = ManagerBO.GetManagerName(managerId, False, Nothing, False, Nothing)
 
@@ -733,7 +733,7 @@ Namespace ManagerProcedureForms
         ''' True - Физическое лицо
         ''' False - Юридическое лицо
         ''' </returns>
-        Public Function IsProcedureForPhysical(ProcedureId As String) As Boolean
+        Public Function IsProcedureForPhysical(ProcedureId As String) As Boolean Implements IExternalCreateProcedure.IsProcedureForPhysical
             ' Throws FormatException when ProcedureId is not a Guid string.
             Return DBCommon.ProcedureForPhysical(New Guid(ProcedureId))
         End Function
@@ -743,11 +743,11 @@ Namespace ManagerProcedureForms
         ''' </summary>
         ''' <param name="ProcedureId">Id процедуры</param>
         ''' <returns></returns>
-        Public Function IsProcedureWithPacketRequest(ProcedureId As String) As Boolean
+        Public Function IsProcedureWithPacketRequest(ProcedureId As String) As Boolean Implements IExternalCreateProcedure.IsProcedureWithPacketRequest
             Return DBCommon.ProcedureWithPacketRequest(New Guid(ProcedureId))
         End Function
 
-        Public Function GetProcedureCost(procId As String) As String
+        Public Function GetProcedureCost(procId As String) As String Implements IExternalCreateProcedure.GetProcedureCost
 
             Dim procGuid As Guid = Guid.Empty
 
@@ -958,7 +958,7 @@ Namespace ManagerProcedureForms
             End Try
         End Function
 
-        Public Function AsyncCheckAndGetProcedureInfo() As String
+        Public Function AsyncCheckAndGetProcedureInfo() As String Implements IExternalCreateProcedure.AsyncCheckAndGetProcedureInfo
             _checkWorker = New System.ComponentModel.BackgroundWorker
 
             Dim requestId As Guid = Guid.NewGuid
@@ -1213,7 +1213,7 @@ Namespace ManagerProcedureForms
             Return LicenseManager2.CurrentLicense.license_id
         End Function
 
-        Public Function GetAvailableProjectGroup() As String
+        Public Function GetAvailableProjectGroup() As String Implements IExternalCreateProcedure.GetAvailableProjectGroup
             Try
                 Dim js = New JavaScriptSerializer
                 Dim controller = New UserPermissionController(DB.g_Connection)
@@ -1226,11 +1226,11 @@ Namespace ManagerProcedureForms
             End Try
         End Function
 
-        Public Function IsTrial() As Boolean
+        Public Function IsTrial() As Boolean Implements IExternalCreateProcedure.IsTrial
             Return LicenseInfo2.Connector.IsTrial
         End Function
 
-        Public Function GetSearchOptions() As String
+        Public Function GetSearchOptions() As String Implements IExternalPassportProps.GetSearchOptions
             Dim token As String = GetToken()
 
             ' Search is marked available only when a licence token exists, and support counts as

@@ -209,7 +209,7 @@ Partial Public Class ProcedureSelectForm
 #End Region
 
 #Region "Private Parts"
-    Public Function IsEnterprise() As Boolean
+    Public Function IsEnterprise() As Boolean Implements IExternalSelectNewProcedure.IsEnterprise
         Return False
     End Function
 

@@ -113,7 +113,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Уведомить фронтенд о закрытии формы c сохранением содержимого для последующего сохранения
         ''' </summary>
-        Public Sub OkButton(reportContentJson As String)
+        Public Sub OkButton(reportContentJson As String) Implements IRegistryReportData.OkButton
             ' Round-tripping through RegistryReportData rewrites the page's JSON in the same shape
             ' and order that GetContent produces and drops fields the class does not have. This is
             ' what lets the string comparison below detect an untouched report.
@@ -139,7 +139,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Уведомить фронтенд о закрытии формы без сохранения данных
         ''' </summary>
-        Public Sub CloseButton()
+        Public Sub CloseButton() Implements IRegistryReportData.CloseButton
             ' ReportContent keeps the value it had, so the caller should not treat it as edited.
             DialogResult = System.Windows.Forms.DialogResult.Cancel
             Me.Close()
@@ -170,7 +170,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Получение содержимого формы
         ''' </summary>
-        Public Function GetContent() As String
+        Public Function GetContent() As String Implements IRegistryReportData.GetContent
             Dim data As RegistryReportData = New RegistryReportData
             If Not String.IsNullOrEmpty(ReportContent) Then
                 ' This text is written by Json.NET but read back with JavaScriptSerializer, which

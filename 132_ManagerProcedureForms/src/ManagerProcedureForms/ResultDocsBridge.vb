@@ -55,7 +55,7 @@ Public Class ResultDocsBridge
     ''' error or an empty result it returns Nothing. The module is disposed before the result is
     ''' inspected.
     ''' </summary>
-    Public Function ResultDocsRequest(login As String, password As String, dateFrom As Date, dateTo As Date) As String
+    Public Function ResultDocsRequest(login As String, password As String, dateFrom As Date, dateTo As Date) As String Implements IRPAuthBridge.ResultDocsRequest
         Dim result As ResultDocsResponse
         Using rpss As RPSSModule = New RPSSModule
             result = rpss.GetResultDocs(_managerInn, login, password, dateFrom, dateTo)
@@ -95,7 +95,7 @@ Public Class ResultDocsBridge
     ''' Returns the folder only if it exists and holds at least one file directly, otherwise
     ''' Nothing. Subfolders alone do not count.
     ''' </summary>
-    Public Function GetFolderPathToResultDocs() As String
+    Public Function GetFolderPathToResultDocs() As String Implements IRPAuthBridge.GetFolderPathToResultDocs
         Dim folderPath As String = GetManagerFolderPathToResultDocs()
         If Directory.Exists(folderPath) AndAlso Directory.GetFiles(folderPath).Length > 0 Then Return folderPath
         Return Nothing

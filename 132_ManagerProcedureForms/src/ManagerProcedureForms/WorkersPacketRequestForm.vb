@@ -80,7 +80,7 @@ Partial Public Class WorkersPacketRequestForm
         Return "workersPacketRequest"
     End Function
 
-    Public Overrides Sub CloseForm()
+    Public Overrides Sub CloseForm() Implements IWorkersPacketRequestExternal.CloseForm
         Me.Close()
     End Sub
 

@@ -457,7 +457,7 @@ Public Class Auction2ContentView
     ''' runs on the UI thread. BrowserTopLevelControl must be non-null, so the browser has to be
     ''' inside a form.
     ''' </summary>
-    Public Sub ReconnectToRetp()
+    Public Sub ReconnectToRetp() Implements IAuctionRETPExternal.ReconnectToRetp
         If Not reconnectingToRetp Then
             CType(browser.TopLevelControl, Control).BeginInvoke(Sub()
                                                                     reconnectingToRetp = True

@@ -621,7 +621,7 @@ Public Class PersonalItemPage
         Return PersonalItemController.IsManagerProcedureOfType()
     End Function
 
-    Public Sub LogAjaxError(message As String, errorJson As String)
+    Public Sub LogAjaxError(message As String, errorJson As String) Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.PersonalItem.IExternalPersonalItem.LogAjaxError
         _log.ErrorFormat("{0}, errorJson: {1}", message, errorJson)
     End Sub
 

@@ -40,12 +40,12 @@ Public Class AccountGroupForm
     ''' Setting DialogResult closes the modal dialog, so the page's OK and cancel calls end
     ''' ShowDialog.
     ''' </summary>
-    Public Sub OkForm(json As String)
+    Public Sub OkForm(json As String) Implements IAccountGroupProps.OkForm
         AccountGroupInfo = JsonConvert.DeserializeObject(Of GARTARO.Domain.Accounts.AccountGroupInfo)(json)
         Me.DialogResult = DialogResult.OK
     End Sub
 
-    Public Sub CloseForm()
+    Public Sub CloseForm() Implements IAccountGroupProps.CloseForm
         Me.DialogResult = DialogResult.Cancel
     End Sub
 
@@ -58,7 +58,7 @@ Public Class AccountGroupForm
         Return JsonConvert.SerializeObject(AccountGroupInfo)
     End Function
 
-    Public Function CreateDebtorBankAccount() As String
+    Public Function CreateDebtorBankAccount() As String Implements IAccountGroupProps.CreateDebtorBankAccount
         Dim bridge = New DebtorAccountBridge()
         Dim manProcId = DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId
         Dim form = New FormDebtorAccount(_reportDate, _balanceDate, bridge, _accountDataSet, manProcId, _contextId, WorkspaceState.CurrentUser.Id, False, False, False)

@@ -101,7 +101,7 @@ Public Class AuctionContentView
         Return ""
     End Function
 
-    Public Function AskAboutNewAuction() As Boolean
+    Public Function AskAboutNewAuction() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Auction.IAuctionExternal.AskAboutNewAuction
 
         ' A new auction is created only when the notice returns True, and the same answer goes
         ' back to the caller.
@@ -158,7 +158,7 @@ Public Class AuctionContentView
         CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SMS_Create_Auction, Nothing)
     End Sub
 
-    Public Sub OpenUrl(url As String)
+    Public Sub OpenUrl(url As String) Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Auction.IAuctionExternal.OpenUrl
         ' Null, empty and non-http(s) values are ignored.
         If (Not String.IsNullOrEmpty(url)) Then
             If (url.StartsWith("https://") OrElse url.StartsWith("http://")) Then

@@ -354,7 +354,7 @@ Partial Public Class CreditorsNotificationForm
         Return newFileFullPath
     End Function
 
-    Public Sub OpenProcedureDocCopy()
+    Public Sub OpenProcedureDocCopy() Implements IExternalPacketCreditorsNotification.OpenProcedureDocCopy
         Dim managerProcedureRow = ManagerProcedureBO.GetByManProcId(_procId).ManagerProcedure.FirstOrDefault()
         If IsNothing(managerProcedureRow) Then
             Log.ErrorFormat("Процедура с идентификатором: {0} не найдена", _procId.ToString())

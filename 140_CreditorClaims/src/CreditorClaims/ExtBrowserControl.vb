@@ -37,7 +37,7 @@ Public Class ExtBrowserControl
         End Get
     End Property
 
-    Public Sub OpenCustomUrl(eEfrsbSetting As String)
+    Public Sub OpenCustomUrl(eEfrsbSetting As String) Implements OBVEVO.WebForms.Interfaces.IAnalyticsExternal.OpenCustomUrl
         If (Not String.IsNullOrEmpty(eEfrsbSetting)) AndAlso eEfrsbSetting.StartsWith("https://") Then
             Diagnostics.Process.Start(eEfrsbSetting)
         End If

@@ -382,7 +382,7 @@ Partial Public Class ManagerProcedureForm
     ''' Unknown tab names are ignored. The flag names do not match the tab names: "publish" sets
     ''' _isSubsidiaryLoaded and "manProcTeam" sets _additionalTabReady2.
     ''' </summary>
-    Public Sub SetTabReady(tabName As String) Implements IManagerProcedurePropsExternal.SetTabReady
+    Public Sub SetTabReady(tabName As String) Implements IManagerProcedurePropsExternal.SetTabReady, OBVEVO.WebForms.Interfaces.IManagerProcedureForm.SetTabReady
         Select Case tabName
             Case "main"
                 _generalTabReady = True

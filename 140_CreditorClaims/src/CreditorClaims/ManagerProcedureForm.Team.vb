@@ -167,7 +167,7 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Открытие видеоинструкции
         ''' </summary>
-        Public Sub OpenInstructions()
+        Public Sub OpenInstructions() Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).OpenInstructions
             Process.Start("https://help.vendor.example/ama.php?id=28")
         End Sub
 

@@ -155,7 +155,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' Получение названия текущего контрагент
     ''' </summary>
     ''' <returns></returns>
-    Public Function GetKO(shortName As String) As String
+    Public Function GetKO(shortName As String) As String Implements IManagerReportPreviewExternal.GetKO
         Return _regulationContacts.GetRegulationContactFromMimelio(shortName)
     End Function
 
@@ -193,7 +193,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' <summary>
     ''' Открытие окна настроек секций отчёта
     ''' </summary>
-    Public Sub OpenReportSettings() Implements IManagerReportPreviewExternal.OpenReportSettings
+    Public Sub OpenReportSettings() Implements IManagerReportPreviewExternal.OpenReportSettings, IManagerReportPreviewExternal.OpenReportSettings
         Dim formProperties As New FormProperties()
         formProperties.RemoveHiddenTabs()
         formProperties.SelectTab("TabReport")
@@ -366,7 +366,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' <summary>
     ''' Получение данных для выстраивания дерева отчёта 
     ''' </summary>
-    Public Function GetContentModel() As String
+    Public Function GetContentModel() As String Implements IManagerReportPreviewExternal.GetContentModel
         Return _recipientsBuilder.BuildRecipientsJson()
     End Function
 
@@ -1043,7 +1043,7 @@ Partial Public Class ManagerReportPreviewForm2
         Return result
     End Function
 
-    Public Function PrintReport(reportHtml As String, withSign As Boolean, Optional savePath As String = Nothing) As String Implements IManagerReportPreviewExternal.PrintReport
+    Public Function PrintReport(reportHtml As String, withSign As Boolean, Optional savePath As String = Nothing) As String Implements IManagerReportPreviewExternal.PrintReport, IManagerReportPreviewExternal.PrintReport
         _savePath = savePath
         _withSign = withSign
         Dim result = RunJSAction("PrintReport", reportHtml)
@@ -1335,7 +1335,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' <summary>
     ''' Always throws; the calling page script receives the exception.
     ''' </summary>
-    Public Function OpenFormInfoAboutFADebtorPhysical() As String
+    Public Function OpenFormInfoAboutFADebtorPhysical() As String Implements IManagerReportPreviewExternal.OpenFormInfoAboutFADebtorPhysical
         Throw New Exception("Данная форма открывается только на форме нового превью отчёта АУ для ФЛ")
     End Function
 
@@ -1460,7 +1460,7 @@ Partial Public Class ManagerReportPreviewForm2
         Return path
     End Function
 
-    Public Function AskAndCreateDirectory(directoryPath As String) As Boolean Implements IGenerateReportInPDFExternal.AskAndCreateDirectory
+    Public Function AskAndCreateDirectory(directoryPath As String) As Boolean Implements IGenerateReportInPDFExternal.AskAndCreateDirectory, IGenerateReportInPDFExternal.AskAndCreateDirectory
         Dim yesNo = Alert.OkCancel(Nothing, $"Папки с названием {Path.GetFileName(directoryPath)} не существует. Создать и продолжить?")
         If yesNo Then
             Try

@@ -1064,7 +1064,7 @@ Namespace CreditorClaims
         ''' </summary>
         ''' <param name="jsonResult"></param>
         ''' <returns></returns>
-        Public Function UpdateManagerParametrs(ByVal jsonResult As String) As String
+        Public Function UpdateManagerParametrs(ByVal jsonResult As String) As String Implements IManagerTaskPropsExternal.UpdateManagerParametrs
             ' This method is not part of the interface, but it is public and so page script can
             ' still call it through ObjectForScripting. Errors are never thrown to the caller. The
             ' exception message is returned inside the JSON result instead.

@@ -263,7 +263,7 @@ Public Class MoveProcedureForm
     ''' Returned as a JSON array of 31 names in this order: twenty-one appellate courts, then ten
     ''' district courts. The page receives names only, with no ids.
     ''' </summary>
-    Public Function GetCourts() As String
+    Public Function GetCourts() As String Implements IManagerProcedureMoveExternal(Of ManProcMoveProcedure).GetCourts
         Dim courts As String() = {
                 "Первый арбитражный апелляционный суд",
                 "Второй арбитражный апелляционный суд",

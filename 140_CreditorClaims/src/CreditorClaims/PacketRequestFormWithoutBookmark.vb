@@ -1254,7 +1254,7 @@ Partial Public Class PacketRequestForm
     ''' shortened. For example, "Некоммерческое партнерство «X»" → "НП «X»". A start of 1 and a
     ''' count of -1 replace every occurrence in the whole string.
     ''' </summary>
-    Function GetSroJson() As String
+    Function GetSroJson() As String Implements IExternalPacketRequest.GetSroJson
         Dim contactsTemp = ContactAPI.Instance.GetSROList()
         For Each contactTemp As IDictionary(Of String, Object) In contactsTemp
             contactTemp("stitle") = Replace(
@@ -1573,7 +1573,7 @@ Partial Public Class PacketRequestForm
     ''' declension with the gender flag; other names get generic declension. If analysis returns
     ''' Nothing, the input is returned as given.
     ''' </summary>
-    Public Function MorphSpouseName(spouseName As String) As String
+    Public Function MorphSpouseName(spouseName As String) As String Implements IExternalPacketRequest.MorphSpouseName
         Dim result As String
         Dim declinable = New Склонятель().Проанализировать(spouseName, New Признак() {})
         If declinable IsNot Nothing Then
@@ -1675,7 +1675,7 @@ Partial Public Class PacketRequestForm
     ''' whenever content was read, even if analytics fails. If the JSON cannot be parsed, content
     ''' stays empty and only the error is logged.
     ''' </summary>
-    Public Sub OpenRequestWordArgs(fileListJson As String)
+    Public Sub OpenRequestWordArgs(fileListJson As String) Implements IExternalPacketRequest.OpenRequestWordArgs
         Dim content As String = String.Empty
         Try
             Dim fileArgs = Newtonsoft.Json.JsonConvert.DeserializeObject(Of WordRequestArgs)(fileListJson)

@@ -236,7 +236,7 @@ Public Class PersonFinancialParamsForm
     ''' <summary>
     ''' A category other than 1 or 2 returns an empty string.
     ''' </summary>
-    Public Function GetLivingWageAfterChangeWorkerCategory(ueInfoText As String) As String
+    Public Function GetLivingWageAfterChangeWorkerCategory(ueInfoText As String) As String Implements IExternalPersonParamsFinanaliz.GetLivingWageAfterChangeWorkerCategory
         Dim livingWageWorkerCategoryVal = String.Empty
 
         If _LivingWageDeptor <> String.Empty Then

@@ -88,7 +88,7 @@ Public Class ProcedureContinueHistoryForm2
         Return If(latestDate IsNot Nothing, CType(latestDate.ProcedureContinueDate, DateTime?), Nothing)
     End Function
 
-    Public Function GetContent() As String
+    Public Function GetContent() As String Implements IManagerProcedureContinueHistory.GetContent
         Return JsonConvert.SerializeObject(Me.AMProcedureContinueDates)
     End Function
 
@@ -101,7 +101,7 @@ Public Class ProcedureContinueHistoryForm2
     ''' Returns the new entry as JSON for the page to insert, or Nothing on cancel. The stored list
     ''' changes only through SetContent.
     ''' </summary>
-    Public Function AddProcedureContinueDate() As String
+    Public Function AddProcedureContinueDate() As String Implements IManagerProcedureContinueHistory.AddProcedureContinueDate
         Using view As New FormProcedureContinueDate(New ProcedureContinueInfo)
             If view.ShowDialog(Me) = DialogResult.OK Then
                 Return JsonConvert.SerializeObject(view.CurrentProcedureContinueInfo)

@@ -50,19 +50,19 @@ Partial Public Class ProcedureExchangeForm
     End Sub
 #End Region
 
-    Public Function GetSupportIsActive() As Boolean
+    Public Function GetSupportIsActive() As Boolean Implements IExternalNewProcedureExchange.GetSupportIsActive
         ' Support info is refreshed first so MaxSupportDate is current; a date equal to now still
         ' counts as active.
         SupportHelper.GetSupportInfo()
         Return SupportHelper.MaxSupportDate >= DateTime.Now()
     End Function
 
-    Public Function GetIsTrial() As Boolean
+    Public Function GetIsTrial() As Boolean Implements IExternalNewProcedureExchange.GetIsTrial
         Return Launcher.Host.IsTrial
     End Function
 
 
-    Public Function GetManagerAcceptOffertsData() As String
+    Public Function GetManagerAcceptOffertsData() As String Implements IExternalNewProcedureExchange.GetManagerAcceptOffertsData
         Dim json As String
         ' With no manager id, default offer settings are returned without a database query.
         If _identificationId = Guid.Empty Then
@@ -82,7 +82,7 @@ Partial Public Class ProcedureExchangeForm
         Return json
     End Function
 
-    Public Function GetUserDataExchangeSettings() As String
+    Public Function GetUserDataExchangeSettings() As String Implements IExternalNewProcedureExchange.GetUserDataExchangeSettings
         Dim methodResult = UserBO.GetById(WorkspaceState.CurrentUser.Id)
         If methodResult.User.Count > 0 Then
             Dim user = methodResult.User(0)
@@ -104,7 +104,7 @@ Partial Public Class ProcedureExchangeForm
         End If
     End Function
 
-    Public Sub ShowActivateSupportForm()
+    Public Sub ShowActivateSupportForm() Implements IExternalNewProcedureExchange.ShowActivateSupportForm
         LicenseManager.OpenRsitSite()
         ' The license is re-read after the site opens so the reloaded page reports the new support
         ' status.
@@ -115,7 +115,7 @@ Partial Public Class ProcedureExchangeForm
     End Sub
 
 
-    Public Function GetCaseNumber() As String
+    Public Function GetCaseNumber() As String Implements IExternalNewProcedureExchange.GetCaseNumber
         ' Without a case number, the verdict number of the procedure record is used. If that
         ' lookup fails, the error is logged and the empty value is returned.
         If String.IsNullOrEmpty(_caseNumber) Then
@@ -143,7 +143,7 @@ Partial Public Class ProcedureExchangeForm
 #End Region
 #Region "Аргументы при закрытии формы"
 
-    Public Sub StartExchangeForNewProcedure(settingsJson As String)
+    Public Sub StartExchangeForNewProcedure(settingsJson As String) Implements IExternalNewProcedureExchange.StartExchangeForNewProcedure
         ' In local database mode this returns before ExchangeAction and DialogResult are set, so
         ' the dialog stays open.
         If Settings.Instance.IsLocalDB Then
@@ -171,13 +171,13 @@ Partial Public Class ProcedureExchangeForm
         Close()
     End Sub
 
-    Public Sub SkipExchange()
+    Public Sub SkipExchange() Implements IExternalNewProcedureExchange.SkipExchange
         DialogResult = DialogResult.OK
         ExchangeAction = ProcedureStepResult.SkipExchange
         Close()
     End Sub
 
-    Public Sub BackToProcedureSelect()
+    Public Sub BackToProcedureSelect() Implements IExternalNewProcedureExchange.BackToProcedureSelect
         DialogResult = DialogResult.OK
         ExchangeAction = ProcedureStepResult.BackToSelectProcedure
         Close()
@@ -185,7 +185,7 @@ Partial Public Class ProcedureExchangeForm
 
 #Region "Сайты/почта"
 
-    Public Sub OpenSite(siteUrlId As String)
+    Public Sub OpenSite(siteUrlId As String) Implements IExternalNewProcedureExchange.OpenSite
         Dim url As String = String.Empty
         ' Unknown ids leave the address empty, so nothing is opened.
         Select Case siteUrlId
@@ -233,7 +233,7 @@ Partial Public Class ProcedureExchangeForm
         End If
     End Function
 
-    Public Sub MailToSupport()
+    Public Sub MailToSupport() Implements IExternalNewProcedureExchange.MailToSupport
         Process.Start("mailto:" & Settings.Instance.SupportEmail)
     End Sub
 

@@ -113,7 +113,7 @@ Namespace CreditorClaims
         ''' Reports False to the page in every mode; the enterprise flag used by the loaders is not
         ''' read here.
         ''' </summary>
-        Public Function IsEnterprise() As Boolean
+        Public Function IsEnterprise() As Boolean Implements IExternalSelectNewProcedure.IsEnterprise
             Return False
         End Function
         ''' <summary>
@@ -130,7 +130,7 @@ Namespace CreditorClaims
             End Select
 
         End Sub
-        Public Sub OkCloseForm()
+        Public Sub OkCloseForm() Implements IExternalSelectNewProcedure.OkCloseForm
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Result = RegistrationChoice.ProcedureSelected
             Me.Close()
@@ -140,13 +140,13 @@ Namespace CreditorClaims
         ''' OK together with RegisterWithStandartForm tells the caller to open the standard
         ''' registration form instead.
         ''' </summary>
-        Public Sub SkipCloseForm()
+        Public Sub SkipCloseForm() Implements IExternalSelectNewProcedure.SkipCloseForm
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Result = RegistrationChoice.RegisterWithStandartForm
             Me.Close()
         End Sub
 
-        Public Sub CancelCloseForm()
+        Public Sub CancelCloseForm() Implements IExternalSelectNewProcedure.CancelCloseForm
             Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
             Result = RegistrationChoice.None
             Me.Close()
@@ -155,7 +155,7 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Sets the result without closing; closing is left to the caller.
         ''' </summary>
-        Public Sub GoStandartProcedureForm()
+        Public Sub GoStandartProcedureForm() Implements IExternalSelectNewProcedure.GoStandartProcedureForm
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Result = RegistrationChoice.RegisterWithStandartForm
         End Sub

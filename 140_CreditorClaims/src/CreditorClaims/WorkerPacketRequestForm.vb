@@ -81,7 +81,7 @@ Public Class WorkerPacketRequestForm
     ''' Удалить форму
     ''' </summary>
     ''' <remarks></remarks>
-    Public Overrides Sub CloseForm()
+    Public Overrides Sub CloseForm() Implements IWorkersPacketRequestExternal.CloseForm
         Me.Close()
     End Sub
 

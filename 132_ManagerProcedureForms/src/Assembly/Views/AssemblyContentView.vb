@@ -335,22 +335,22 @@ Namespace Assembly.Views
             Return result
         End Function
 
-        Sub SetDocumentsGenerationType(isPackage As Boolean) Implements IAssembly.SetDocumentsGenerationType
+        Sub SetDocumentsGenerationType(isPackage As Boolean) Implements IAssembly.SetDocumentsGenerationType, IExternalDocuments.SetDocumentsGenerationType
             _log.Warn("AssemblyContentView - начали IAssembly.SetDocumentsGenerationType")
             AssemblyController.SetDocumentsGenerationType(isPackage)
         End Sub
 
-        Function GetDocumentsGenerationType() As Boolean Implements IAssembly.GetDocumentsGenerationType
+        Function GetDocumentsGenerationType() As Boolean Implements IAssembly.GetDocumentsGenerationType, IExternalDocuments.GetDocumentsGenerationType
             _log.Warn("AssemblyContentView - начали IAssembly.GetDocumentsGenerationType")
             Return AssemblyController.GetDocumentsGenerationType()
         End Function
 
-        Sub GenerateNotify(json As String) Implements IAssembly.GenerateNotify
+        Sub GenerateNotify(json As String) Implements IAssembly.GenerateNotify, IExternalDocuments.GenerateNotify
             _log.Warn("AssemblyContentView - начали IAssembly.GenerateNotify")
             AssemblyController.SendAssemblyDocument(json, False)
         End Sub
 
-        Sub GenerateNotifyPackage(json As String, isPackage As Boolean) Implements IAssembly.GenerateNotifyPackage
+        Sub GenerateNotifyPackage(json As String, isPackage As Boolean) Implements IAssembly.GenerateNotifyPackage, IExternalDocuments.GenerateNotifyPackage
             _log.Warn("AssemblyContentView - начали IAssembly.GenerateNotifyPackage")
             AssemblyController.SendAssemblyDocument(json, isPackage)
         End Sub
@@ -371,7 +371,7 @@ Namespace Assembly.Views
             Alert.Info(Nothing, $"Для {section} формирование Уведомления о собрании в формате PDF находится в процессе разработки")
         End Sub
 
-        Sub PrintEnvelope(json As String) Implements IAssembly.PrintEnvelope
+        Sub PrintEnvelope(json As String) Implements IAssembly.PrintEnvelope, IExternalDocuments.PrintEnvelope
             _log.Warn("AssemblyContentView - начали IAssembly.PrintEnvelope")
             AssemblyController.PrintEnvelopes(json)
         End Sub
@@ -433,7 +433,7 @@ Namespace Assembly.Views
         ''' certificate, or Nothing if none was chosen. Ignore returns the literal "Без
         ''' сертификата". Any other dialog result returns Nothing.
         ''' </summary>
-        Function ShowDigitalSignatureDialog(jsonManagerProcedureList As String) As String Implements IPdfForm.ShowDigitalSignatureDialog
+        Function ShowDigitalSignatureDialog(jsonManagerProcedureList As String) As String Implements IPdfForm.ShowDigitalSignatureDialog, IExternalDocuments.ShowDigitalSignatureDialog
             MIRENOR.API.WebBrowserSettings.UserCacheFolder = IO.Path.Combine(Environment.GetFolderPath(
                                                                  Environment.SpecialFolder.ApplicationData),
                                                                  "EvvoTo\AMA\WebView2_Cache\")
@@ -632,7 +632,7 @@ Namespace Assembly.Views
             End If
         End Function
 
-        Sub GenerateTemplateById(json As String, Assembly As String) Implements IAssembly.GenerateTemplateById
+        Sub GenerateTemplateById(json As String, Assembly As String) Implements IAssembly.GenerateTemplateById, IExternalDocuments.GenerateTemplateById
             _log.Warn("AssemblyContentView - начали IAssembly.GenerateTemplateById")
             AssemblyController.OpenAssemblyDocument(json, Assembly)
         End Sub
@@ -662,7 +662,7 @@ Namespace Assembly.Views
             Return AssemblyController.GetDebtorName()
         End Function
 
-        Function GetActionId(assemblyId As String) As String
+        Function GetActionId(assemblyId As String) As String Implements IAssembly.GetActionId
             _log.Warn("AssemblyContentView - начали IAssembly.GetActionId")
             Dim Id = AssemblyController.GetActionId(assemblyId)
             Return Id
@@ -673,7 +673,7 @@ Namespace Assembly.Views
             Return AssemblyController.GetDefaultAddressesForAssembly(strJsonProcedureList, isFromIndividual)
         End Function
 
-        Sub GenerateBulletinPackage(json As String, isPackage As Boolean) Implements IAssembly.GenerateBulletinPackage
+        Sub GenerateBulletinPackage(json As String, isPackage As Boolean) Implements IAssembly.GenerateBulletinPackage, IExternalDocuments.GenerateBulletinPackage
             _log.Warn("AssemblyContentView - начали IAssembly.GenerateBulletinPackage")
             AssemblyController.PrintBallotPackage(json, isPackage)
         End Sub
@@ -688,17 +688,17 @@ Namespace Assembly.Views
             Return AssemblyController.GetFullAgenda()
         End Function
 
-        Sub GenerateVoteList() Implements IAssembly.GenerateVoteList
+        Sub GenerateVoteList() Implements IAssembly.GenerateVoteList, IExternalDocuments.GenerateVoteList
             _log.Warn("AssemblyContentView - начали IAssembly.GenerateVoteList")
             AssemblyController.ShowDocumentsBrowser()
         End Sub
 
-        Function GetDefaultReceptionTimeJson() As String
+        Function GetDefaultReceptionTimeJson() As String Implements IAssembly.GetDefaultReceptionTimeJson
             _log.Warn("AssemblyContentView - начали IAssembly.GetDefaultReceptionTimeJson")
             Return AssemblyController.GetDefaultReceptionTime()
         End Function
 
-        Sub SetDefaultReceptionTime(json As String, datetimeReceptionJson As String)
+        Sub SetDefaultReceptionTime(json As String, datetimeReceptionJson As String) Implements IAssembly.SetDefaultReceptionTime
             _log.Warn("AssemblyContentView - начали IAssembly.SetDefaultReceptionTime")
             AssemblyController.SetDefaultReceptionTime(json, datetimeReceptionJson)
         End Sub
@@ -735,11 +735,11 @@ Namespace Assembly.Views
             Return AssemblyController.SaveRepresentative(json)
         End Function
 
-        Function CreateNewRepresentative(json As String) As String
+        Function CreateNewRepresentative(json As String) As String Implements IAssembly.CreateNewRepresentative
             Return AssemblyController.CreateRepresentative2(json)
         End Function
 
-        Function DeleteRepresentative(json As String) As Boolean
+        Function DeleteRepresentative(json As String) As Boolean Implements IAssembly.DeleteRepresentative
             Dim result As Boolean
             Dim id As Guid
             ' An id that is not a GUID returns False without calling the controller.

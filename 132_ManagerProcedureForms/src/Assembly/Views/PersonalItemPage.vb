@@ -691,7 +691,7 @@ Public Class PersonalItemPage
         Return newAccountJson
     End Function
 
-    Public Function GetBanks() As String
+    Public Function GetBanks() As String Implements IExternalPersonalItem.GetBanks
         Dim contacts = ContactBO.GetNotPhysical(Guid.Empty).Contact
         Dim banks = contacts.Where(Function(c) c.type_id = DBCommon.GetGuid(CType(6, DBCommon.ContactType)))
         Dim result = banks.Select(Function(c) CreditorMapper.BuildBankSearchResult(c))
@@ -709,7 +709,7 @@ Public Class PersonalItemPage
         Return SearchResultMapper.GetJsonResults(contactsDS)
     End Function
 
-    Public Function GetSearchOptions() As String
+    Public Function GetSearchOptions() As String Implements IExternalPersonalItem.GetSearchOptions
         Try
             Dim searchToken = String.Empty
             Dim searchAvailable As Boolean = True

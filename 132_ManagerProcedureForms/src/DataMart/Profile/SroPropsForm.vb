@@ -91,7 +91,7 @@ Partial Public Class SroPropsForm
             End Sub)
     End Sub
 
-    Public Function EditAddress(assporteData As String) As String
+    Public Function EditAddress(assporteData As String) As String Implements ISROPropsExternal.EditAddress
         Dim callbackId = Guid.NewGuid()
         EditAddress(callbackId, assporteData)
         Return callbackId.ToString()

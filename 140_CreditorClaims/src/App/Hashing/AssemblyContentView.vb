@@ -1074,7 +1074,7 @@ Namespace App.Hashing
         ''' <summary>
         ''' Values is parsed as the procedure id. A value that is not a Guid gives False.
         ''' </summary>
-        Public Function GetShowInManagerReportValue(Values As String) As Boolean
+        Public Function GetShowInManagerReportValue(Values As String) As Boolean Implements IAssembly.GetShowInManagerReportValue
             Dim ProcId As Guid = Guid.Empty
             If Guid.TryParse(Values, ProcId) Then
                 Return CreditorClaims.AssemblyController.AssemblyControllerInstance.GetShowInManagerReport(ProcId)
@@ -1084,7 +1084,7 @@ Namespace App.Hashing
 
         End Function
 
-        Public Sub SaveShowInManagerReportValue(ByVal Value As Boolean, ByVal Values As String)
+        Public Sub SaveShowInManagerReportValue(ByVal Value As Boolean, ByVal Values As String) Implements IAssembly.SaveShowInManagerReportValue
 
             Dim ProcId As Guid = Guid.Empty
             ' A value that is not a Guid is silently ignored, and nothing is saved.
@@ -1094,7 +1094,7 @@ Namespace App.Hashing
 
         End Sub
 
-        Public Sub SetTrueShowInManagerReportValueIfAddedQuestion(Values As String, MeetingId As String)
+        Public Sub SetTrueShowInManagerReportValueIfAddedQuestion(Values As String, MeetingId As String) Implements IAssembly.SetTrueShowInManagerReportValueIfAddedQuestion
             Dim ProcId As Guid = Guid.Empty
             ' Only MeetingId is parsed; Values is passed through as text.
             If Guid.TryParse(MeetingId, ProcId) Then

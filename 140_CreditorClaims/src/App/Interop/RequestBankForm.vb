@@ -658,7 +658,7 @@ Public Class RequestBankForm
     ''' Returns at once. The chosen path arrives later through window.externalObj.success with this
     ''' id.
     ''' </summary>
-    Public Function OpenFolderDialog(folderPath As String) As String
+    Public Function OpenFolderDialog(folderPath As String) As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.OpenFolderDialog
 
         Dim strResultId = Guid.NewGuid
 
@@ -973,7 +973,7 @@ Public Class RequestBankForm
         Return content
     End Function
 
-    Public Sub OnAddManagerSign()
+    Public Sub OnAddManagerSign() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.OnAddManagerSign
         Dim controller As ManagerProcedureForms.MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController)
         With controller
             .DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.Adding_signature, Nothing)

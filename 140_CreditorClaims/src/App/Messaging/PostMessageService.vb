@@ -75,7 +75,7 @@ Public Class PostMessageService
             _manProcId = value
         End Set
     End Property
-    Public Sub SetOwner(troller As Windows.Forms.IWin32Window)
+    Public Sub SetOwner(troller As Windows.Forms.IWin32Window) Implements IEfrsbPostMessage.SetOwner
         ' Until this is called, GetOwner returns Nothing.
         _winOw = troller
     End Sub
