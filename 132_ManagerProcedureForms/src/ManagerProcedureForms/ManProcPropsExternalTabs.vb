@@ -251,7 +251,7 @@ Namespace ManagerProcedureForms
 
             ' Each foundation sends an appeal court only when its type is Resolute. Otherwise it
             ' sends an empty string, so a stored court is not shown for other document types.
-            obj.BeginFoundation.FoundationType = CType(ManProc.beginFoundation, DBCommon.DocumentOnInproductionProcedure)
+            obj.BeginFoundation.FoundationType = CType(ManProc.beginFoundation, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)
             obj.BeginFoundation.DocDate = DateStringFromRow(ManProc, "procedure_start")
             obj.BeginFoundation.ResoluteDate = DateStringFromRow(ManProc, "proc_start_resolute")
             If obj.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
@@ -260,7 +260,7 @@ Namespace ManagerProcedureForms
                 obj.BeginFoundation.AppealCourt = String.Empty
             End If
 
-            obj.ManagerAssingFoundation.FoundationType = CType(ManProc.appointFoundation, DBCommon.DocumentOnInproductionProcedure)
+            obj.ManagerAssingFoundation.FoundationType = CType(ManProc.appointFoundation, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)
             obj.ManagerAssingFoundation.DocDate = DateStringFromRow(ManProc, "assigned_manager_date")
             obj.ManagerAssingFoundation.ResoluteDate = DateStringFromRow(ManProc, "assigned_manager_resolute")
             If obj.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
@@ -269,7 +269,7 @@ Namespace ManagerProcedureForms
                 obj.ManagerAssingFoundation.AppealCourt = String.Empty
             End If
 
-            obj.DeceasedFoundation.FoundationType = CType(ManProc.deceased_foundation, DBCommon.DocumentOnInproductionProcedure)
+            obj.DeceasedFoundation.FoundationType = CType(ManProc.deceased_foundation, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)
             obj.DeceasedFoundation.DocDate = DateStringFromRow(ManProc, "deceased_foundation_date")
             obj.DeceasedFoundation.ResoluteDate = DateStringFromRow(ManProc, "deceased_resolution_date")
             If obj.DeceasedFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
@@ -405,7 +405,7 @@ Namespace ManagerProcedureForms
                                                        .FedresursMessageNumber = StringFromRow(ManProc, "fedresurs_number"),
                                                        .CreditorRegistryCloseDate = DateStringFromRow(ManProc, "registryclose_date"),
                                                        .ManagerEmail = StringFromRow(ManProc, "manager_email")}
-            obj.BeginFoundation.FoundationType = CType(ManProc.beginFoundation, DBCommon.DocumentOnInproductionProcedure)
+            obj.BeginFoundation.FoundationType = CType(ManProc.beginFoundation, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)
             ' This tab checks the raw value 2 and a non-null court. When either check fails,
             ' AppealCourt keeps its default value instead of an empty string.
             If ManProc.beginFoundation = 2 AndAlso Not ManProc.Isbegin_foundation_courtNull Then

@@ -280,7 +280,7 @@ Namespace CreditorClaims
 
             generalTab.Judge.Title = GetStringValue(ManProc, "judge_name")
 
-            generalTab.BeginFoundation.FoundationType = CType(ManProc.beginFoundation, DBCommon.DocumentOnInproductionProcedure)
+            generalTab.BeginFoundation.FoundationType = CType(ManProc.beginFoundation, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)
             generalTab.BeginFoundation.DocDate = GetShortDateString(ManProc, "procedure_start")
             generalTab.BeginFoundation.ResoluteDate = GetShortDateString(ManProc, "proc_start_resolute")
             ' An appeal court is sent only for the SuzeviyaSvyasniyaSud foundation type. Every
@@ -291,7 +291,7 @@ Namespace CreditorClaims
                 generalTab.BeginFoundation.AppealCourt = String.Empty
             End If
 
-            generalTab.ManagerAssingFoundation.FoundationType = CType(ManProc.appointFoundation, DBCommon.DocumentOnInproductionProcedure)
+            generalTab.ManagerAssingFoundation.FoundationType = CType(ManProc.appointFoundation, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)
             generalTab.ManagerAssingFoundation.DocDate = GetShortDateString(ManProc, "assigned_manager_date")
             generalTab.ManagerAssingFoundation.ResoluteDate = GetShortDateString(ManProc, "assigned_manager_resolute")
             If generalTab.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
@@ -300,7 +300,7 @@ Namespace CreditorClaims
                 generalTab.ManagerAssingFoundation.AppealCourt = String.Empty
             End If
 
-            generalTab.DeceasedFoundation.FoundationType = CType(ManProc.deceased_foundation, DBCommon.DocumentOnInproductionProcedure)
+            generalTab.DeceasedFoundation.FoundationType = CType(ManProc.deceased_foundation, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)
             generalTab.DeceasedFoundation.DocDate = GetShortDateString(ManProc, "deceased_foundation_date")
             generalTab.DeceasedFoundation.ResoluteDate = GetShortDateString(ManProc, "deceased_resolution_date")
             If generalTab.DeceasedFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution Then
@@ -442,7 +442,7 @@ Namespace CreditorClaims
                 .ManagerEmail = GetStringValue(ManProc, "manager_email")
             }
 
-            tab.BeginFoundation.FoundationType = CType(ManProc.beginFoundation, DBCommon.DocumentOnInproductionProcedure)
+            tab.BeginFoundation.FoundationType = CType(ManProc.beginFoundation, OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)
             ' Unlike the main tab, AppealCourt is left at its default unless the type matches and
             ' the court column is not null.
             If ManProc.beginFoundation = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution AndAlso Not ManProc.Isbegin_foundation_courtNull Then

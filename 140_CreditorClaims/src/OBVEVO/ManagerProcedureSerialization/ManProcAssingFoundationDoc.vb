@@ -9,7 +9,7 @@ Namespace OBVEVO.ManagerProcedureSerialization
     Public Class ManProcAssingFoundationDoc
 
         <JsonProperty("foundationType")>
-        Public FoundationType As DocumentOnInproductionProcedure
+        Public FoundationType As OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure
 
         <JsonProperty("docDate")>
         Public DocDate As String

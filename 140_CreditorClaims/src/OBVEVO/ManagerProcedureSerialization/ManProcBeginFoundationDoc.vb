@@ -8,7 +8,7 @@ Namespace OBVEVO.ManagerProcedureSerialization
         ''' Not created up front, so it stays Nothing unless the JSON supplies foundationType.
         ''' </summary>
         <JsonProperty("foundationType")>
-        Public FoundationType As DocumentOnInproductionProcedure
+        Public FoundationType As OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure
 
         <JsonProperty("docDate")>
         Public DocDate As String

@@ -8,7 +8,7 @@ Namespace OBVEVO.ManagerProcedureSerialization
     Public Class ManProcDeceasedFoundation
 
         <JsonProperty("foundationType")>
-        Public FoundationType As DocumentOnInproductionProcedure
+        Public FoundationType As OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure
 
         <JsonProperty("docDate")>
         Public DocDate As String
