@@ -6,7 +6,7 @@ Namespace CreditorClaims
 Public Class DepositBridge
     Implements IDepositBridge
 
-    Public Function OpenInfoAboutDeposit(Sum As String, troller As IWin32Window, selectedRow As ManagerProcedureDS) As String Implements IDepositBridge.OpenInfoAboutDeposit, IDepositBridge.OpenInfoAboutDeposit
+    Public Function OpenInfoAboutDeposit(Sum As String, troller As IWin32Window, selectedRow As ManagerProcedureDS) As String Implements IDepositBridge.OpenInfoAboutDeposit
         Dim model = Json.JsonConvert.DeserializeObject(Of ProcedureDepositInfoModel)(Sum)
         Dim infoAboutDeposit As New OBVEVO.Domain.ManagerProcedure.InfoAboutDeposit()
 
@@ -90,7 +90,7 @@ Public Class DepositBridge
         Return Json.JsonConvert.SerializeObject(model)
     End Function
 
-    Public Sub OpenDocumentInWORD(listProcedureWithDeposit As ProcedureWithDeposit, troller As IWin32Window, dsProcedure As ManagerProcedureDS) Implements IDepositBridge.OpenDocumentInWORD, IDepositBridge.OpenDocumentInWORD
+    Public Sub OpenDocumentInWORD(listProcedureWithDeposit As ProcedureWithDeposit, troller As IWin32Window, dsProcedure As ManagerProcedureDS) Implements IDepositBridge.OpenDocumentInWORD
         Dim selectedListRows As New List(Of ManagerProcedureDS.ManagerProcedureRow)
         For Each item In listProcedureWithDeposit.procedureList
             If item.IsSelected = True Then
@@ -145,7 +145,7 @@ Public Class DepositBridge
         End If
     End Function
 
-    Public Sub GenerateDocumentInPdf(listProcedureWithDeposit As ProcedureWithDeposit, troller As IWin32Window, dsProcedure As ManagerProcedureDS, path As String, ueInfoText As Boolean, cal_group_title As Boolean) Implements IDepositBridge.GenerateDocumentInPdf, IDepositBridge.GenerateDocumentInPdf
+    Public Sub GenerateDocumentInPdf(listProcedureWithDeposit As ProcedureWithDeposit, troller As IWin32Window, dsProcedure As ManagerProcedureDS, path As String, ueInfoText As Boolean, cal_group_title As Boolean) Implements IDepositBridge.GenerateDocumentInPdf
 
         ' While this flag is True, generation may proceed. It is cleared only when the folder is
         ' missing and was not created.

@@ -247,7 +247,7 @@ Partial Public Class ManagerReportPreviewForm
         Return JsonConvert.SerializeObject(Date.Compare(WorkspaceState.MaxSupportDate.Date, Date.Now.Date) >= 0)
     End Function
 
-    Public Sub ShowShowInactiveSupportWarning() Implements IManagerReportPreviewExternal.ShowShowInactiveSupportWarning, IManagerReportPreviewExternal.ShowShowInactiveSupportWarning
+    Public Sub ShowShowInactiveSupportWarning() Implements IManagerReportPreviewExternal.ShowShowInactiveSupportWarning
         Dim form As New SupportActivationForm
         form.ShowDialog(Me)
     End Sub
@@ -309,7 +309,7 @@ Partial Public Class ManagerReportPreviewForm
     ''' <summary>
     '''   Подготовить документы к выгрузке в Мой Арбитр
     ''' </summary>
-    Public Sub PrepareDocumentsForMyArbitr(manProcIdText As String) Implements IManagerReportPreviewExternal.PrepareDocumentsForMyArbitr, IManagerReportPreviewExternal.PrepareDocumentsForMyArbitr
+    Public Sub PrepareDocumentsForMyArbitr(manProcIdText As String) Implements IManagerReportPreviewExternal.PrepareDocumentsForMyArbitr
         Dim id As Guid
         Dim errorMessage As String = String.Empty
 
@@ -332,7 +332,7 @@ Partial Public Class ManagerReportPreviewForm
     ''' <summary>
     '''   Открыть форму подписания
     ''' </summary>
-    Public Sub OpenDocSignForm(manProcIdText As String) Implements IManagerReportPreviewExternal.OpenDocSignForm, IManagerReportPreviewExternal.OpenDocSignForm
+    Public Sub OpenDocSignForm(manProcIdText As String) Implements IManagerReportPreviewExternal.OpenDocSignForm
         Dim id As Guid
 
         If Not Guid.TryParse(manProcIdText, id) Then
@@ -380,7 +380,7 @@ Partial Public Class ManagerReportPreviewForm
         Return JsonConvert.SerializeObject(HeaderDataHelper.BuildHeaderTable(HeaderBO.GetTableByDocumentId(documentId, managerData, managerProcedure), headerDocumentId))
     End Function
 
-    Public Sub OpenReportSettings() Implements IManagerReportPreviewExternal.OpenReportSettings, IManagerReportPreviewExternal.OpenReportSettings
+    Public Sub OpenReportSettings() Implements IManagerReportPreviewExternal.OpenReportSettings
         Dim form As New FormProperties
         form.RemoveHiddenTabs()
         form.SelectTab("TabReport")
@@ -1348,7 +1348,7 @@ Partial Public Class ManagerReportPreviewForm
         Return callbackId
     End Function
 
-    Public Function PrintReport(template As String, withSign As Boolean, Optional signFileName As String = Nothing) As String Implements IManagerReportPreviewExternal.PrintReport, IManagerReportPreviewExternal.PrintReport
+    Public Function PrintReport(template As String, withSign As Boolean, Optional signFileName As String = Nothing) As String Implements IManagerReportPreviewExternal.PrintReport
         scanfilename = signFileName
         _withSign = withSign
         Dim callbackId As String = CallAsync("PrintReport", template)
@@ -1657,7 +1657,7 @@ Partial Public Class ManagerReportPreviewForm
         Me.DialogResult = DialogResult.OK
     End Sub
 
-    Public Sub OpenMassReportForm() Implements IManagerReportPreviewExternal.OpenMassReportForm, IManagerReportPreviewExternal.OpenMassReportForm
+    Public Sub OpenMassReportForm() Implements IManagerReportPreviewExternal.OpenMassReportForm
         Dim isOpened As Boolean = False
         Dim factory As New FormMassReportFactory(_massReportController)
 
@@ -1705,7 +1705,7 @@ Partial Public Class ManagerReportPreviewForm
         End If
     End Function
 
-    Public Function AskAndCreateDirectory(folderPath As String) As Boolean Implements IGenerateReportInPDFExternal.AskAndCreateDirectory, IGenerateReportInPDFExternal.AskAndCreateDirectory
+    Public Function AskAndCreateDirectory(folderPath As String) As Boolean Implements IGenerateReportInPDFExternal.AskAndCreateDirectory
         If Alert.OkCancel(Nothing, String.Format("Папки с названием {0} не существует. Создать и продолжить?", Path.GetFileName(folderPath))) Then
             Try
                 Directory.CreateDirectory(folderPath)

@@ -193,7 +193,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' <summary>
     ''' Открытие окна настроек секций отчёта
     ''' </summary>
-    Public Sub OpenReportSettings() Implements IManagerReportPreviewExternal.OpenReportSettings, IManagerReportPreviewExternal.OpenReportSettings
+    Public Sub OpenReportSettings() Implements IManagerReportPreviewExternal.OpenReportSettings
         Dim formProperties As New FormProperties()
         formProperties.RemoveHiddenTabs()
         formProperties.SelectTab("TabReport")
@@ -1043,7 +1043,7 @@ Partial Public Class ManagerReportPreviewForm2
         Return result
     End Function
 
-    Public Function PrintReport(reportHtml As String, withSign As Boolean, Optional savePath As String = Nothing) As String Implements IManagerReportPreviewExternal.PrintReport, IManagerReportPreviewExternal.PrintReport
+    Public Function PrintReport(reportHtml As String, withSign As Boolean, Optional savePath As String = Nothing) As String Implements IManagerReportPreviewExternal.PrintReport
         _savePath = savePath
         _withSign = withSign
         Dim result = RunJSAction("PrintReport", reportHtml)
@@ -1460,7 +1460,7 @@ Partial Public Class ManagerReportPreviewForm2
         Return path
     End Function
 
-    Public Function AskAndCreateDirectory(directoryPath As String) As Boolean Implements IGenerateReportInPDFExternal.AskAndCreateDirectory, IGenerateReportInPDFExternal.AskAndCreateDirectory
+    Public Function AskAndCreateDirectory(directoryPath As String) As Boolean Implements IGenerateReportInPDFExternal.AskAndCreateDirectory
         Dim yesNo = Alert.OkCancel(Nothing, $"Папки с названием {Path.GetFileName(directoryPath)} не существует. Создать и продолжить?")
         If yesNo Then
             Try

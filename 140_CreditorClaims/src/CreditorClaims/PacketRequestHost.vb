@@ -918,7 +918,7 @@ Public Class PacketRequestHost
     End Function
 
     Public Function GetSroDeclension(ByVal sroName As String) _
-        As Declension(Of String) Implements IPacketRequestBridge.GetSroDeclension, IPacketRequestBridge.GetSroDeclension
+        As Declension(Of String) Implements IPacketRequestBridge.GetSroDeclension
         Dim item = New Declension(Of String) _
             With {.Nominative = ManagerBO.GetSroNameToPadezh(sroName, Declension.Padezh.Nominative),
              .Genitive = ManagerBO.GetSroNameToPadezh(sroName, Declension.Padezh.Genitive),
@@ -1032,7 +1032,7 @@ Public Class PacketRequestHost
         Return JsonConvert.SerializeObject(ContactAPI.Instance.SearchContragents(query, New SearchOptions()))
     End Function
 
-    Public Function EditSpouse(ByVal currentSpouse As Spouse) As Spouse Implements IPacketRequestBridge.EditSpouse, IPacketRequestBridge.EditSpouse
+    Public Function EditSpouse(ByVal currentSpouse As Spouse) As Spouse Implements IPacketRequestBridge.EditSpouse
         Using spouseForm = New FormSpouseProps(currentSpouse, New Addresses.DataMartStatistic())
             spouseForm.SearchSubdivisionsSettings = GetSearchOptions()
             ' Cancelling returns the spouse that was passed in.
