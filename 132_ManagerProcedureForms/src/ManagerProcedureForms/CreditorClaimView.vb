@@ -10,7 +10,7 @@ Imports OBVEVO.Common.ViewUtils
 
 Namespace ManagerProcedureForms
 Public Class CreditorClaimView
-	Inherits BaseContentView
+	Inherits GridSectionControl
 
 #Region "Fields"
 

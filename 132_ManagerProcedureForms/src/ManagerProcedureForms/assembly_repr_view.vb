@@ -18,7 +18,7 @@ Namespace ManagerProcedureForms
 ''' loads and fills the grid at once.
 ''' </summary>
 Public Class RepresentativesView
-    Inherits GridListView
+    Inherits ObjectListControl
     Private fSonDoc As Guid
     Private fAssemblyId As Guid = Guid.Empty
 

@@ -24,7 +24,7 @@ Imports RetpModule = valvinia.[mod].retp.binded.[Module]
 
 Namespace OBVEVO
     Public Class Auction2Controller
-        Inherits AuctionPopupController
+        Inherits CreditorClaims.GridViewBase
 
         ''' <summary>
         ''' Timing record for one page request. Started is wall-clock time for the log line, and
