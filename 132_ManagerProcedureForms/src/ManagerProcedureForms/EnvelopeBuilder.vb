@@ -27,7 +27,7 @@ Module EnvelopeBuilder
    Public Function GetSenderName(ByVal managerGuid As Guid _
                             , ByVal procedureGuid As Guid _
                             , Optional ByVal debtor As DeptorDS.DeptorRow = Nothing _
-                            , Optional ByVal declensionCase As Padezh = Padezh.Impetious _
+                            , Optional ByVal declensionCase As Padezh = Padezh.Nominative _
       ) As String
 
       ' A manager row must exist for managerGuid, because row 0 is read without a count check.
@@ -147,11 +147,11 @@ Module EnvelopeBuilder
 
       If procedureGuid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) OrElse
          procedureGuid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
-         Data.FromName = GetSenderName(managerGuid, procedureGuid, debtor, Padezh.Impetious)
+         Data.FromName = GetSenderName(managerGuid, procedureGuid, debtor, Padezh.Nominative)
          Data.FromNameGenitive = Data.FromName
          Data.FromNameDative = GetSenderName(managerGuid, procedureGuid, debtor, Padezh.Dative)
       Else
-         Data.FromName = GetSenderName(managerGuid, procedureGuid, debtor, Padezh.Impetious)
+         Data.FromName = GetSenderName(managerGuid, procedureGuid, debtor, Padezh.Nominative)
          Data.FromNameGenitive = Data.FromName
          Data.FromNameDative = GetSenderName(managerGuid, procedureGuid, debtor, Padezh.Dative)
       End If

@@ -59,7 +59,7 @@ Namespace ManagerProcedureForms
         Private ReadOnly _hasDataExchangeAccess As Boolean
         Private ReadOnly _fromDataExchange As Boolean = False
         Private _passportController As PassportDocumentController
-        Private Shared _log As ILog = LogManager.GetLogger(GetType(ProcedureCreateForm))
+        Private Shared _log As log4net.ILog = LogManager.GetLogger(GetType(ProcedureCreateForm))
         Private _courtProcedure As CourtProcedureInfo
         Private _closeRequested As Boolean = False
         Public _pdfPath As String

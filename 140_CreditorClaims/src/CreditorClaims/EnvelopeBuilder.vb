@@ -15,7 +15,7 @@ Module EnvelopeBuilder
     ''' </summary>
     Public Function BuildFromName(ByVal operatorID As Guid, ByVal managerProcedureType As Guid, _
                             Optional ByVal DeptorInfo As OBVEVO.Data.DeptorDS.DeptorRow = Nothing, _
-                            Optional ByVal padezh As OBVEVO.Domain.Declension.Padezh = OBVEVO.Domain.Declension.Padezh.ИменительныйПадеж) As String
+                            Optional ByVal padezh As OBVEVO.Domain.Declension.Padezh = OBVEVO.Domain.Declension.Padezh.Nominative) As String
         Dim messager As OBVEVO.Data.ManagerDS.ManagerRow = OBVEVO.Data.BO.ManagerBO.GetById(operatorID).Manager(0)
         Dim messagerFIO As OBVEVO.Domain.Declension.DeclensionFIOInfo = OBVEVO.Data.BO.ManagerDeclension.GetNameDeclension(messager)
         Dim deptorNameDeclension As OBVEVO.Domain.Declension.DeclensionFIOInfo = Nothing
@@ -129,7 +129,7 @@ Module EnvelopeBuilder
         OrElse managerProcedureType = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) _
         Then
             data.FromName = BuildFromName(operatorID, managerProcedureType, DeptorInfo,
-                OBVEVO.Domain.Declension.Padezh.ИменительныйПадеж)
+                OBVEVO.Domain.Declension.Padezh.Nominative)
 
             ' The genitive form is copied from the nominative, not declined separately.
             data.FromNameGenitive = data.FromName
@@ -138,7 +138,7 @@ Module EnvelopeBuilder
                 OBVEVO.Domain.Declension.Padezh.ДательныйПадеж)
         Else
             data.FromName = BuildFromName(operatorID, managerProcedureType, DeptorInfo,
-                OBVEVO.Domain.Declension.Padezh.ИменительныйПадеж)
+                OBVEVO.Domain.Declension.Padezh.Nominative)
             data.FromNameGenitive = data.FromName
 
             data.FromNameDative = BuildFromName(operatorID, managerProcedureType, DeptorInfo,

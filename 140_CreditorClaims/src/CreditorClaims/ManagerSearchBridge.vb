@@ -92,7 +92,7 @@ Public Class ManagerSearchBridge
     ''' The logger is named after the form type, so entries from this bridge appear under the form's
     ''' logger.
     ''' </summary>
-    Private Shared _logger As ILog = LogManager.GetLogger(GetType(ManagerSearchForm2))
+    Private Shared _logger As log4net.ILog = LogManager.GetLogger(GetType(ManagerSearchForm2))
 
     ''' <summary>
     ''' Экземпляр картроллера
