@@ -157,7 +157,7 @@ Public Class CalendarActionHandler
                 Dim formPacketRequest = New PacketRequestForm(cal_group_title.ManProcId, PartyKind.Debtor, CType(Operations(workId), DBCommon.RequestTypeEnum()))
                 formPacketRequest.ShowDialog(cal_group_title.MainForm)
             Else
-                Dim guiExternal = New PacketRequestHost(WorkspaceState.CurrentManagerId,
+                Dim guiExternal = New PacketRequestBridge(WorkspaceState.CurrentManagerId,
                                                      cal_group_title.DebtorID,
                                                      cal_group_title.ManProcId,
                                                      cal_group_title.ProcedureID,

@@ -121,7 +121,7 @@ Namespace CreditorClaims
         End Sub
 
         Public Sub ShowFormBankPacketRequest(owner As System.Windows.Forms.Form) Implements IDebtorAccountsTabBridge.ShowFormBankPacketRequest
-            Dim bridge As New PacketRequestHost(WorkspaceState.CurrentManagerId, AMAState.DebtorID,
+            Dim bridge As New PacketRequestBridge(WorkspaceState.CurrentManagerId, AMAState.DebtorID,
                 AMAState.ManProcId, AMAState.ProcedureID, owner)
             Dim PacketRequestExternal = GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildBankPacketRequestExternal(
                 OBVEVO.Data.DB.g_Connection, bridge, Nothing, False)

@@ -430,7 +430,7 @@ Namespace CreditorClaims
                 Dim spouseForm As New PacketRequestForm(_debtorId2, _caseId, _debtorId, _managerProcedureId, PartyKind.Spouse, Nothing)
                 spouseForm.ShowDialog(Me)
             Else
-                Dim spousesPacketBridge = New PacketRequestHost(WorkspaceState.CurrentManagerId, Me.AMAState.DebtorID, Me.AMAState.ManProcId, Me.AMAState.ProcedureID, Me.AMAState.MainForm)
+                Dim spousesPacketBridge = New PacketRequestBridge(WorkspaceState.CurrentManagerId, Me.AMAState.DebtorID, Me.AMAState.ManProcId, Me.AMAState.ProcedureID, Me.AMAState.MainForm)
 
                 Dim bridge As UnionPacketRequestExternal = DirectCast(PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, spousesPacketBridge, Nothing, True), UnionPacketRequestExternal)
                 controller.DoSendStatisticToDatamart(DMStatisticSections.SpousesAndRelativesPackageRequest, Nothing)

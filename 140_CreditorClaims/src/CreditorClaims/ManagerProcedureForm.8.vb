@@ -458,7 +458,7 @@ Namespace CreditorClaims
             ' Physical-person procedures use the union packet request unless the old mode is
             ' turned on in settings.
             If DBCommon.ProcedureForPhysical(_procedureId) AndAlso Not Settings.Instance.UseOldPacketRequest Then
-                Dim rp As New PacketRequestHost(_managerId, _deptorId, _manProcId, _procedureId, Me)
+                Dim rp As New PacketRequestBridge(_managerId, _deptorId, _manProcId, _procedureId, Me)
                 Dim exp As GARTARO.PacketRequest.Forms.UnionPacketRequestExternal = GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, rp, Nothing, False)
                 du.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FillingPacketRequestCorrector, Nothing)
                 Using frm As New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(exp, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.Union)

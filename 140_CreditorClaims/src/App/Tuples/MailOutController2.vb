@@ -289,7 +289,7 @@ Public Class MailOutController2
         ' The union packet request form is used for individual-debtor procedures unless the legacy
         ' form is forced in settings.
         If DBCommon.ProcedureForPhysical(AMAState.ProcedureID) AndAlso Not Settings.Instance.UseOldPacketRequest Then
-            Dim bridge = New PacketRequestHost(WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ManProcId,
+            Dim bridge = New PacketRequestBridge(WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ManProcId,
                                                          AMAState.ProcedureID, AMAState.MainForm)
             Dim toPacketRequest = CType(PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, bridge, Nothing, False), UnionPacketRequestExternal)
             Using requestForm = New UnionPacketRequestForm(toPacketRequest, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, PacketRequestKind.Debtor)
