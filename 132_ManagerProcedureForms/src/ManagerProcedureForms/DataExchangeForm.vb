@@ -738,7 +738,7 @@ Namespace ManagerProcedureForms
             Return False
         End Function
 
-        Public Sub OpenRsitWithLoginPopup() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.OpenRsitWithLoginPopup
+        Public Sub OpenRsitWithLoginPopup() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.OpenDordadorWithLoginPopup
             Dim url As String = InstructionUrlHelper.GetUrl(InstructionUrlIds.MimelioRequestsSection)
             OpenWebSite(url)
         End Sub

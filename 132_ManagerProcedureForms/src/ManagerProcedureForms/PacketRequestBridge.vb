@@ -114,7 +114,7 @@ Public Class PacketRequestBridge
         End If
     End Sub
 
-    Public Sub SetOwnerWindow(owner As IWin32Window) Implements IPacketRequestBridge.SetOwnerWindow
+    Public Sub SetOwnerWindow(owner As IWin32Window) Implements IPacketRequestBridge.SetOwner
         _owner = owner
     End Sub
 

@@ -185,11 +185,11 @@ Partial Public Class RegisterExchangeProcedureForm
         If (Not String.IsNullOrEmpty(siteUrl)) Then OpenUrl(siteUrl)
     End Sub
 
-    Public Function OpenRsitSite() As String Implements IExternalNewProcedureExchange.OpenRsitSite
+    Public Function OpenRsitSite() As String Implements IExternalNewProcedureExchange.OpenDordadorSite
         Return OpenUrl(Settings.Instance.RsitLink)
     End Function
 
-    Public Function OpenRsitProfile() As String Implements IExternalNewProcedureExchange.OpenRsitProfile
+    Public Function OpenRsitProfile() As String Implements IExternalNewProcedureExchange.OpenDordadorProfile
         Return OpenUrl(Settings.Instance.RsitProfileLink)
     End Function
 
