@@ -161,7 +161,7 @@ Partial Public Class ManagerProcedureForm
 
 #Region "Public Properties"
 
-    Public ReadOnly Property ManProcId As Guid
+    Public ReadOnly Property ManProcId As Guid Implements IManagerProcedurePropsExternal.ManProcId
         Get
             Return _manProcId
         End Get
@@ -170,7 +170,7 @@ Partial Public Class ManagerProcedureForm
     ''' <summary>
     ''' Returns the procedure type id, not the case id; use ManProcId for the case itself.
     ''' </summary>
-    Public ReadOnly Property ProcedureId As Guid
+    Public ReadOnly Property ProcedureId As Guid Implements IManagerProcedurePropsExternal.ProcedureId
         Get
             Return _procedureTypeId
         End Get

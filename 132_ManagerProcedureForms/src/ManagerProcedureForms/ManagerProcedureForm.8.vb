@@ -459,7 +459,7 @@ Namespace ManagerProcedureForms
       End If
     End Sub
 
-    Public Sub OpenKadArbitr(reditorClaim As String) Implements IManagerProcedurePropsExternal.OpenKadArbitr
+    Public Sub OpenKadArbitr(reditorClaim As String) Implements IManagerProcedurePropsExternal.OpenKadArbitr, IManagerProcedureForm.OpenKadArbitr
       OBVEVO.Interop.Arbitr.OpenPageOfActOnArbitr(reditorClaim)
     End Sub
 

@@ -390,7 +390,7 @@ Partial Public Class ManagerProcedureForm
     ''' <summary>
     ''' Tab names not listed here are ignored.
     ''' </summary>
-    Public Sub SetTabReady(ByVal tabName As String)
+    Public Sub SetTabReady(ByVal tabName As String) Implements IManagerProcedureForm.SetTabReady, IManagerProcedurePropsExternal.SetTabReady
         Select Case tabName
             Case "main"
                 _hasChanges = True

@@ -35,7 +35,7 @@ Public Class SubscriptionExpiredBridge
     Private Shared Logger As log4net.ILog =
             log4net.LogManager.GetLogger(GetType(SubscriptionExpiredBridge))
 
-    Public Sub OpenDordador()
+    Public Sub OpenDordador() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.IBridgeSubscriptionExpired.OpenRsit
         ' A failure is logged and not thrown back into the page script.
         Try
             Process.Start("https://portal.example/auth/")

@@ -551,7 +551,7 @@ Partial Public Class ManagerProcedureForm
 
 #End Region
 
-    Public Sub OpenKadArbitr(Sum As String) Implements IManagerProcedurePropsExternal.OpenKadArbitr
+    Public Sub OpenKadArbitr(Sum As String) Implements IManagerProcedurePropsExternal.OpenKadArbitr, IManagerProcedureForm.OpenKadArbitr
         ' Sum is passed through unchanged.
         OBVEVO.Interop.Arbitr.OpenPageOfActOnArbitr(Sum)
     End Sub

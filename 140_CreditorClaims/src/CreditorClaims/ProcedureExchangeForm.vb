@@ -200,11 +200,11 @@ Partial Public Class ProcedureExchangeForm
         End If
     End Sub
 
-    Public Function OpenRsitSite() As String
+    Public Function OpenRsitSite() As String Implements IExternalNewProcedureExchange.OpenDordadorSite
         Return OpenSitePrivate(Settings.Instance.RsitLink)
     End Function
 
-    Public Function OpenRsitProfile() As String
+    Public Function OpenRsitProfile() As String Implements IExternalNewProcedureExchange.OpenDordadorProfile
         Return OpenSitePrivate(Settings.Instance.RsitProfileLink)
     End Function
 
