@@ -66,7 +66,7 @@ Public Class ManagerDocumentRequestBuilder
     ''' </summary>
     ''' <param name="files">Пути файлов основных вложений запроса.</param>
     ''' <param name="options">Объект доступа к настройкам подготовки документа запроса.</param>
-    Protected Overrides Sub OnPackageSaved(files As List(Of String), options As DocumentPackageOptions)
+    Protected Overrides Sub OnPackageSaved(files As List(Of String), options As PacketDocumentRequest)
         ' Attachments are appended to each request file only when files are saved separately.
         ' SaveAsOne skips both the ruling and the passport.
         If Not options.SaveAsOne Then
@@ -81,7 +81,7 @@ Public Class ManagerDocumentRequestBuilder
     ''' </summary>
     ''' <param name="files">Пути файлов основных вложений запроса.</param>
     ''' <param name="options">Объект доступа к настройкам подготовки документа запроса.</param>
-    Private Sub AddCourtDocKeyWords(files As List(Of String), options As DocumentPackageOptions)
+    Private Sub AddCourtDocKeyWords(files As List(Of String), options As PacketDocumentRequest)
         If options.AddCourtDoc Then
             Dim courtDocNotFound As Boolean = False
             Dim pathCourtDoc As String = Nothing
@@ -134,7 +134,7 @@ Public Class ManagerDocumentRequestBuilder
     ''' </summary>
     ''' <param name="files">Пути файлов основных вложений запроса.</param>
     ''' <param name="options">Объект доступа к настройкам подготовки документа запроса.</param>
-    Private Sub AddManagerPassportKeyWords(files As List(Of String), options As DocumentPackageOptions)
+    Private Sub AddManagerPassportKeyWords(files As List(Of String), options As PacketDocumentRequest)
         ' The passport is attached only for procedure types 9, 10 and 11.
         Dim isFirstTypeProcedure As Boolean =
             _managerProcedureType = 9 OrElse _managerProcedureType = 10 OrElse _managerProcedureType = 11

@@ -401,7 +401,7 @@ Partial Public Class PacketRequestForm
         _bwFormManager.WorkerSupportsCancellation = True
         AddHandler _bwFormManager.DoWork, AddressOf BwFormManagerDoWork
 
-        Dim bwArg = New DocumentPackageOptions() With {
+        Dim bwArg = New PacketDocumentRequest() With {
             .DocNames = JsonConvert.DeserializeObject(Of List(Of String))(bankCardNums),
             .PathToSave = ManagerProcedureListDataTable,
             .OpenAfterSave = openAfterSave,
@@ -446,7 +446,7 @@ Partial Public Class PacketRequestForm
     End Sub
 
     Private Sub BwFormManagerDoWork(sender As Object, e As DoWorkEventArgs)
-        Dim bwArg As DocumentPackageOptions = TryCast(e.Argument, DocumentPackageOptions)
+        Dim bwArg As PacketDocumentRequest = TryCast(e.Argument, PacketDocumentRequest)
         If bwArg IsNot Nothing Then
             Me._lookupHelper.Generate(bwArg)
         End If

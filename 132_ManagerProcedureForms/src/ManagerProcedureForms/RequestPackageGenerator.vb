@@ -58,7 +58,7 @@ Public Class RequestPackageGenerator
     ''' <summary>
     ''' Базовая процедура генерации
     ''' </summary>
-    Public Sub Generate(options As DocumentPackageOptions)
+    Public Sub Generate(options As PacketDocumentRequest)
         Dim index As Integer = 0
         _wordApplication = CreateObject("Word.Application")
         If _wordApplication Is Nothing Then
@@ -100,7 +100,7 @@ Public Class RequestPackageGenerator
     ''' <summary>
     ''' Процедура генерации в один файл
     ''' </summary>
-    Private Sub SaveAsSingleFile(tempFiles() As String, options As DocumentPackageOptions, ByRef index As Integer)
+    Private Sub SaveAsSingleFile(tempFiles() As String, options As PacketDocumentRequest, ByRef index As Integer)
         Dim fileName As New Text.StringBuilder
         Try
             fileName.Append("Пакет_запросов")
@@ -184,7 +184,7 @@ Public Class RequestPackageGenerator
     ''' <summary>
     ''' Процедура генерации документов отдельно
     ''' </summary>
-    Private Sub SaveAsSeparateFiles(tempFiles() As String, options As DocumentPackageOptions, ByRef index As Integer)
+    Private Sub SaveAsSeparateFiles(tempFiles() As String, options As PacketDocumentRequest, ByRef index As Integer)
         ' This becomes True after the first overwrite confirmation, so the user is asked at most
         ' once per package.
         Dim allowWriteLePdf As Boolean = False
@@ -256,7 +256,7 @@ Public Class RequestPackageGenerator
     ''' This is a hook for subclasses. It is called only in separate-files mode, after the loop,
     ''' with the paths of documents that were passed to SaveDocument.
     ''' </summary>
-    Protected Overridable Sub OnPackageSaved(savedFiles As List(Of String), ByVal options As DocumentPackageOptions)
+    Protected Overridable Sub OnPackageSaved(savedFiles As List(Of String), ByVal options As PacketDocumentRequest)
     End Sub
 
     ''' <summary>
@@ -459,7 +459,7 @@ Public Class RequestPackageGenerator
         Process.Start(folderPath)
     End Sub
 
-    Private Sub InsertManagerSign(ByVal options As DocumentPackageOptions)
+    Private Sub InsertManagerSign(ByVal options As PacketDocumentRequest)
         ' Content is checked by type. When it is not a String and ContentList has items, only the
         ' list is signed; otherwise Content is.
         Dim fileContentIsList = Not (TypeOf (options.Content) Is String)
