@@ -94,16 +94,16 @@ Namespace BackgroundTasks
             Get
                 ' Always the shared SchedulerController instance. A value set below only reaches
                 ' the base class.
-                Return SchedulerController.SchedullerControllerInstance
+                Return Global.App.Tuples.SchedullerController.SchedullerControllerInstance
             End Get
             Set(value As IController)
                 MyBase.Controller = value
             End Set
         End Property
 
-        Private ReadOnly Property SchedullerController() As SchedulerController
+        Private ReadOnly Property SchedullerController() As Global.App.Tuples.SchedullerController
             Get
-                Return CType(Controller, SchedulerController)
+                Return CType(Controller, Global.App.Tuples.SchedullerController)
             End Get
         End Property
 
