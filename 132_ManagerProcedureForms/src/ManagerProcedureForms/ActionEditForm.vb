@@ -78,7 +78,6 @@ Partial Public Class ActionEditForm
     Friend WithEvents _openDocumentButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents _deleteDocumentButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents _renameDocumentButton As System.Windows.Forms.ToolBarButton
-    Friend WithEvents _toolBarButton4 As System.Windows.Forms.ToolBarButton
     Friend WithEvents _createMailOutButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents _exportToolButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents _copyDocumentButton As System.Windows.Forms.ToolBarButton

@@ -48,7 +48,6 @@ Partial Public Class ContactEditForm
     Friend WithEvents _bankAccountBox As System.Windows.Forms.TextBox
     Friend WithEvents _bankCorrAccountBox As System.Windows.Forms.TextBox
     Friend WithEvents _bankBikBox As System.Windows.Forms.TextBox
-    Friend WithEvents _label5 As System.Windows.Forms.Label
     Friend WithEvents _contactKppLabel As System.Windows.Forms.Label
     Friend WithEvents _innBox As System.Windows.Forms.TextBox
     Friend WithEvents _kppBox As System.Windows.Forms.TextBox
@@ -73,11 +72,8 @@ Partial Public Class ContactEditForm
     Friend WithEvents _passportGroup As System.Windows.Forms.GroupBox
     Friend WithEvents _passportCombo As System.Windows.Forms.ComboBox
     Friend WithEvents _passportGivenBox As System.Windows.Forms.TextBox
-    Friend WithEvents _label6 As System.Windows.Forms.Label
     Friend WithEvents _passportNumberBox As System.Windows.Forms.TextBox
-    Friend WithEvents _label7 As System.Windows.Forms.Label
     Friend WithEvents _passportSeriesBox As System.Windows.Forms.TextBox
-    Friend WithEvents _label8 As System.Windows.Forms.Label
     Friend WithEvents _bankInfoTab As System.Windows.Forms.TabPage
     Friend WithEvents _createAnalyticsButton As System.Windows.Forms.Button
     Friend WithEvents _analyticsTab As System.Windows.Forms.TabPage

@@ -2,16 +2,12 @@ Namespace CreditorClaims
 Partial Class ItemEditForm
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents _label13 As System.Windows.Forms.Label
     Friend WithEvents _groupsComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents _arrowImages As System.Windows.Forms.ImageList
     Friend WithEvents _moneyPanel As System.Windows.Forms.Panel
     Friend WithEvents _sumBox As System.Windows.Forms.TextBox
-    Friend WithEvents _label18 As System.Windows.Forms.Label
-    Friend WithEvents _label19 As System.Windows.Forms.Label
     Friend WithEvents _currencyComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents _type6ComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents _label21 As System.Windows.Forms.Label
     Friend WithEvents _continueCreationCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents _photosTab As System.Windows.Forms.TabPage
     Friend WithEvents _photoToolBar As System.Windows.Forms.ToolBar
@@ -19,18 +15,14 @@ Partial Class ItemEditForm
     Friend WithEvents _addPhotoButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents _previewCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents _photoListLabel As System.Windows.Forms.Label
-    Friend WithEvents _photoImageList As System.Windows.Forms.ImageList
     Friend WithEvents _openPhotoDialog As System.Windows.Forms.OpenFileDialog
     Friend WithEvents _deletePhotoButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents _showButton As System.Windows.Forms.ToolBarButton
-    Friend WithEvents _label14 As System.Windows.Forms.Label
     Friend WithEvents _commentTab As System.Windows.Forms.TabPage
     Friend WithEvents _commentBox As System.Windows.Forms.TextBox
     Friend WithEvents _assetTagComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents _groupBox1 As System.Windows.Forms.GroupBox
     Friend WithEvents _groupPointValidator As OBVEVO.Common.PointValidate
     Friend WithEvents _accountListBox As System.Windows.Forms.ListBox
-    Friend WithEvents _label15 As System.Windows.Forms.Label
     Friend WithEvents _cadastralNumberLabel As System.Windows.Forms.Label
     Friend WithEvents _cadastralNumberTextBox As System.Windows.Forms.TextBox
     Friend WithEvents _appointmentObjectLabel As System.Windows.Forms.Label
