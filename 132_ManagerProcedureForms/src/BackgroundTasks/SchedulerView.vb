@@ -94,25 +94,25 @@ Namespace BackgroundTasks
             Get
                 ' Always the shared SchedulerController instance. A value set below only reaches
                 ' the base class.
-                Return SchedulerController.SchedullerControllerInstance
+                Return Global.App.Tuples.SchedullerController.SchedullerControllerInstance
             End Get
             Set(value As IController)
                 MyBase.Controller = value
             End Set
         End Property
 
-        Private ReadOnly Property SchedullerController() As SchedulerController
+        Private ReadOnly Property SchedullerController() As Global.App.Tuples.SchedullerController
             Get
-                Return CType(Controller, SchedulerController)
+                Return CType(Controller, Global.App.Tuples.SchedullerController)
             End Get
         End Property
 
-        Protected Overrides ReadOnly Property CurrentState() As ViewState
+        Protected Overrides ReadOnly Property CurrentState() As GridViewState
             Get
                 Return New SchedulerState(Me)
             End Get
         End Property
-        Public Overrides ReadOnly Property ContentViewState() As ViewState
+        Public Overrides ReadOnly Property ContentViewState() As GridViewState
             Get
                 Return CType(State, SchedulerState)
             End Get
@@ -934,7 +934,7 @@ Namespace BackgroundTasks
         ''' <summary>
         ''' Проверка прав пользователя на редактирование задач в календарике
         ''' </summary>
-        Public Function IsOperationAvailable(ByVal operationName As String) As Boolean Implements ISchedullerExternal.IsOperationAvailable
+        Public Function IsOperationAvailable(ByVal operationName As String) As Boolean Implements IUserPermissionChecker.IsOperationAvailable
             ' Outside ProPlus every operation is allowed. In ProPlus operationName is not used,
             ' and each call checks the CommonEmployer.Create operation for the current project
             ' group.
@@ -1077,7 +1077,7 @@ Namespace BackgroundTasks
         ''' <summary>
         ''' Пользуется ли план, лицензией с одним должником
         ''' </summary>
-        Public Function IsOneDebtorLicense() As Boolean
+        Public Function IsOneDebtorLicense() As Boolean Implements ISchedullerExternal.IsOneDebtorLicense
             ' False when no license is loaded.
             Return (Not LicenseManager2.CurrentLicense Is Nothing) AndAlso LicenseManager2.CurrentLicense.debtors_count = 1
         End Function

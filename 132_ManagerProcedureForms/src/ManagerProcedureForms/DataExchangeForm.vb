@@ -738,7 +738,7 @@ Namespace ManagerProcedureForms
             Return False
         End Function
 
-        Public Sub OpenRsitWithLoginPopup() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.OpenRsitWithLoginPopup
+        Public Sub OpenRsitWithLoginPopup() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.OpenDordadorWithLoginPopup
             Dim url As String = InstructionUrlHelper.GetUrl(InstructionUrlIds.MimelioRequestsSection)
             OpenWebSite(url)
         End Sub
@@ -750,7 +750,7 @@ Namespace ManagerProcedureForms
 
 #End Region
 
-        Public Function IsOneDebtorLicense() As Boolean
+        Public Function IsOneDebtorLicense() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.IsOneDebtorLicense
             Return LicenseManager2.CurrentLicense IsNot Nothing AndAlso LicenseManager2.CurrentLicense.debtors_count = 1
         End Function
 

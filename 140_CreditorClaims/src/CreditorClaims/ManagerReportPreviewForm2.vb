@@ -155,7 +155,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' Получение названия текущего контрагент
     ''' </summary>
     ''' <returns></returns>
-    Public Function GetKO(shortName As String) As String
+    Public Function GetKO(shortName As String) As String Implements IManagerReportPreviewExternal.GetKO
         Return _regulationContacts.GetRegulationContactFromMimelio(shortName)
     End Function
 
@@ -366,7 +366,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' <summary>
     ''' Получение данных для выстраивания дерева отчёта 
     ''' </summary>
-    Public Function GetContentModel() As String
+    Public Function GetContentModel() As String Implements IManagerReportPreviewExternal.GetContentModel
         Return _recipientsBuilder.BuildRecipientsJson()
     End Function
 
@@ -1172,7 +1172,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' Открытие формы сведений о ТК из Реестра кредиторов
     ''' </summary>
     ''' <returns></returns>
-    Public Function OperCreditorRegistryDataAboutTK() As String Implements IManagerReportPreviewExternal.OpenCreditorRegistryAboutTK
+    Public Function OperCreditorRegistryDataAboutTK() As String Implements IManagerReportPreviewExternal.OperCreditorRegistryDataAboutTK
         Dim callbackId As Guid = Guid.NewGuid()
         Dim formArgs = New BwFormArgs(callbackId, "OpenRegistryDataForm", String.Empty, String.Empty)
         RunFormOperation(formArgs)
@@ -1335,7 +1335,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' <summary>
     ''' Always throws; the calling page script receives the exception.
     ''' </summary>
-    Public Function OpenFormInfoAboutFADebtorPhysical() As String
+    Public Function OpenFormInfoAboutFADebtorPhysical() As String Implements IManagerReportPreviewExternal.OpenFormInfoAboutFADebtorPhysical
         Throw New Exception("Данная форма открывается только на форме нового превью отчёта АУ для ФЛ")
     End Function
 
@@ -1425,7 +1425,7 @@ Partial Public Class ManagerReportPreviewForm2
 
 #Region "методы работы с файлами"
 
-    Public Function OpenFolderDialog(initialPath As String) As String Implements IManagerReportPreviewExternal.OpenFolderDialog
+    Public Function OpenFolderDialog(initialPath As String) As String Implements IGenerateReportInPDFExternal.OpenFolderDialog
         Dim path = String.Empty
 
         Dim dialog As New FolderBrowserDialog
@@ -1445,7 +1445,7 @@ Partial Public Class ManagerReportPreviewForm2
     ''' Показываем диалоговое окно выбора файла для вывода отчста 
     ''' </summary>
     ''' <returns></returns>
-    Public Function OpenFolder(initialPath As String) As String Implements IManagerReportPreviewExternal.OpenFolder
+    Public Function OpenFolder(initialPath As String) As String Implements IGenerateReportInPDFExternal.OpenFolder
         Dim path As String
 
         Dim openFileDialog = New OpenFileDialog()
@@ -1460,7 +1460,7 @@ Partial Public Class ManagerReportPreviewForm2
         Return path
     End Function
 
-    Public Function AskAndCreateDirectory(directoryPath As String) As Boolean Implements IManagerReportPreviewExternal.AskAndCreateDirectory
+    Public Function AskAndCreateDirectory(directoryPath As String) As Boolean Implements IGenerateReportInPDFExternal.AskAndCreateDirectory
         Dim yesNo = Alert.OkCancel(Nothing, $"Папки с названием {Path.GetFileName(directoryPath)} не существует. Создать и продолжить?")
         If yesNo Then
             Try
@@ -1479,7 +1479,7 @@ Partial Public Class ManagerReportPreviewForm2
         Return False
     End Function
 
-    Public Function ValidatePath(directoryPath As String) As Boolean Implements IManagerReportPreviewExternal.ValidatePath
+    Public Function ValidatePath(directoryPath As String) As Boolean Implements IGenerateReportInPDFExternal.ValidatePath
         'Если путь пустой или не указан, значит валидация не нужна
         If directoryPath = String.Empty Then
             Return True

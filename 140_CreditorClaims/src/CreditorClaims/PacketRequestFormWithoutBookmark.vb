@@ -266,7 +266,7 @@ Partial Public Class PacketRequestForm
         Close()
     End Sub
 
-    Public Sub LogDebug(ByVal [error] As String) Implements IExternalBrowser.LogDebug
+    Public Sub LogDebug(ByVal [error] As String) Implements IExternalPacketRequest.LogDebug
 
     End Sub
 
@@ -1254,7 +1254,7 @@ Partial Public Class PacketRequestForm
     ''' shortened. For example, "Некоммерческое партнерство «X»" → "НП «X»". A start of 1 and a
     ''' count of -1 replace every occurrence in the whole string.
     ''' </summary>
-    Function GetSroJson() As String
+    Function GetSroJson() As String Implements IExternalPacketRequest.GetSroJson
         Dim contactsTemp = ContactAPI.Instance.GetSROList()
         For Each contactTemp As IDictionary(Of String, Object) In contactsTemp
             contactTemp("stitle") = Replace(
@@ -1573,7 +1573,7 @@ Partial Public Class PacketRequestForm
     ''' declension with the gender flag; other names get generic declension. If analysis returns
     ''' Nothing, the input is returned as given.
     ''' </summary>
-    Public Function MorphSpouseName(spouseName As String) As String
+    Public Function MorphSpouseName(spouseName As String) As String Implements IExternalPacketRequest.MorphSpouseName
         Dim result As String
         Dim declinable = New Склонятель().Проанализировать(spouseName, New Признак() {})
         If declinable IsNot Nothing Then
@@ -1675,7 +1675,7 @@ Partial Public Class PacketRequestForm
     ''' whenever content was read, even if analytics fails. If the JSON cannot be parsed, content
     ''' stays empty and only the error is logged.
     ''' </summary>
-    Public Sub OpenRequestWordArgs(fileListJson As String)
+    Public Sub OpenRequestWordArgs(fileListJson As String) Implements IExternalPacketRequest.OpenRequestWordArgs
         Dim content As String = String.Empty
         Try
             Dim fileArgs = Newtonsoft.Json.JsonConvert.DeserializeObject(Of WordRequestArgs)(fileListJson)
@@ -1986,7 +1986,7 @@ Partial Public Class PacketRequestForm
         End Try
     End Sub
 
-    Public Sub AlertInfo(info As String) Implements IExternalBrowser.AlertInfo
+    Public Sub AlertInfo(info As String) Implements IExternalPacketRequest.AlertInfo
         Alert.Info(Me, info)
     End Sub
 
@@ -2019,11 +2019,11 @@ Partial Public Class PacketRequestForm
         Return _regulationContactsBO.GetContactListByDebtorByType(_deptor_id, contactType)
     End Function
 
-    Public Function GetKO(queryText As String) As String Implements IExternalBrowser.GetKO
+    Public Function GetKO(queryText As String) As String Implements IExternalPacketRequest.GetKO
         Return _regulationContactsBO.GetRegulationContactFromMimelio(queryText)
     End Function
 
-    Public Function GetKOByType(queryText As String, contactType As String) As String Implements IExternalBrowser.GetKOByType
+    Public Function GetKOByType(queryText As String, contactType As String) As String Implements IExternalPacketRequest.GetKOByType
         Return _regulationContactsBO.GetRegulationContactByTypeFromMimelio(queryText, contactType)
     End Function
 

@@ -83,14 +83,14 @@ Public Class PersonalItemPage
         End Get
     End Property
 
-    Protected Overrides ReadOnly Property CurrentState As ManagerProcedureForms.ViewState
+    Protected Overrides ReadOnly Property CurrentState As GridViewState
         Get
             ' A new state object is built on every read.
             Return (New PersonalItemViewState(Me))
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ContentViewState As ManagerProcedureForms.ViewState
+    Public Overrides ReadOnly Property ContentViewState As GridViewState
         Get
             Return CType(State, PersonalItemViewState)
         End Get
@@ -691,7 +691,7 @@ Public Class PersonalItemPage
         Return newAccountJson
     End Function
 
-    Public Function GetBanks() As String
+    Public Function GetBanks() As String Implements IExternalPersonalItem.GetBanks
         Dim contacts = ContactBO.GetNotPhysical(Guid.Empty).Contact
         Dim banks = contacts.Where(Function(c) c.type_id = DBCommon.GetGuid(CType(6, DBCommon.ContactType)))
         Dim result = banks.Select(Function(c) CreditorMapper.BuildBankSearchResult(c))
@@ -709,7 +709,7 @@ Public Class PersonalItemPage
         Return SearchResultMapper.GetJsonResults(contactsDS)
     End Function
 
-    Public Function GetSearchOptions() As String
+    Public Function GetSearchOptions() As String Implements IExternalPersonalItem.GetSearchOptions
         Try
             Dim searchToken = String.Empty
             Dim searchAvailable As Boolean = True

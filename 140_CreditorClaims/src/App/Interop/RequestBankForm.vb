@@ -121,7 +121,7 @@ Public Class RequestBankForm
     End Function
 
     Public Sub LogDebug(logMessage As String) _
-        Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.IExternalController.LogDebug
+        Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.LogDebug
 
         log.DebugFormat("js-debug: {0}", logMessage)
     End Sub
@@ -658,7 +658,7 @@ Public Class RequestBankForm
     ''' Returns at once. The chosen path arrives later through window.externalObj.success with this
     ''' id.
     ''' </summary>
-    Public Function OpenFolderDialog(folderPath As String) As String
+    Public Function OpenFolderDialog(folderPath As String) As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.OpenFolderDialog
 
         Dim strResultId = Guid.NewGuid
 
@@ -900,13 +900,13 @@ Public Class RequestBankForm
     End Sub
 
     Public Sub MailToSupport() Implements _
-        OBVEVO.WebForms.Interfaces _
-        .IExternalLogic.MailToSupport
+        OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures _
+        .IExternalPacketRequestBank.MailToSupport
         Process.Start("mailto:" + OBVEVO.Common.Settings.Instance.SupportEmail)
     End Sub
 
     Public Sub ShowActivateSupport() Implements _
-        OBVEVO.WebForms.Interfaces.IExternalController.ShowActivateSupport
+        OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.ShowActivateSupport
         CreditorClaims.LicenseManager.OpenDordadorSite()
     End Sub
 
@@ -973,7 +973,7 @@ Public Class RequestBankForm
         Return content
     End Function
 
-    Public Sub OnAddManagerSign()
+    Public Sub OnAddManagerSign() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.OnAddManagerSign
         Dim controller As ManagerProcedureForms.MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController)
         With controller
             .DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.Adding_signature, Nothing)
