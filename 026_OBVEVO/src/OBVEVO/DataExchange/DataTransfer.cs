@@ -109,7 +109,7 @@ namespace OBVEVO.DataExchange
         public DataTransfer(DataTransferSettings dtSettings)
         {
             OBVEVO.Data.BO.FileStorageBO.CreateDataTransferLogsFolder();
-            string datamartLink = GARTARO.Common.Settings.Instance.DatamartAPILink;
+            string datamartLink = OBVEVO.Common.Settings.Instance.DatamartAPILink;
             DataMartClient = new gartaro.datamart.Client(datamartLink);
 
             _dataTransferSettings = dtSettings;
@@ -442,7 +442,7 @@ namespace OBVEVO.DataExchange
                         }
                         log.DebugFormat("Должник: {0}", jsSerializer.Serialize(uploadInfo.debtor));
                         log.DebugFormat("Данные о процедуре: {0}", jsSerializer.Serialize(uploadInfo.procedure));
-                        log.DebugFormat("Версия LORDATEC: {0}", uploadInfo.AmaVersion);
+                        log.DebugFormat("Версия LORDATEC: {0}", uploadInfo.GartaroVersion);
                         log.DebugFormat("Обмениваться с Bankro.TECH: {0}", uploadInfo.allow_ctb);
                     }
                     res = DataMartClient.Upload(uploadInfo);
@@ -530,8 +530,8 @@ namespace OBVEVO.DataExchange
             StringBuilder uploadInfoUrl = new StringBuilder();
             uploadInfoUrl.Append(DataMartClient.base_url.TrimEnd('/'));
             uploadInfoUrl.AppendFormat("/UploadProcedureInfo?ctb_allow={0}", uploadInfo.allow_ctb);
-            if (!string.IsNullOrEmpty(uploadInfo.AmaVersion))
-                uploadInfoUrl.AppendFormat("&ama-version={0}", uploadInfo.AmaVersion);
+            if (!string.IsNullOrEmpty(uploadInfo.GartaroVersion))
+                uploadInfoUrl.AppendFormat("&ama-version={0}", uploadInfo.GartaroVersion);
             uploadInfoUrl.AppendFormat("&manager[name]={0}", uploadInfo.manager.name);
             uploadInfoUrl.AppendFormat("&manager[surname]={0}", uploadInfo.manager.surname);
             uploadInfoUrl.Append("&manager[patronymic]=").Append(uploadInfo.manager.patronymic);
@@ -568,7 +568,7 @@ namespace OBVEVO.DataExchange
             FedresursMessageLoader messageLoader = null;
             try
             {
-                messageLoader = new FedresursMessageLoader(GARTARO.Data.DB.g_Connection);
+                messageLoader = new FedresursMessageLoader(OBVEVO.Data.DB.g_Connection);
                 messageLoader.StartLoadMessagesByDebtors += OnStartLoadMessagesByDebtors;
                 messageLoader.StartLoadMessages += OnStartLoadMessages;
                 messageLoader.FinishedLoadMessages += OnFinishedLoadMessages;
@@ -1212,7 +1212,7 @@ namespace OBVEVO.DataExchange
                     processCounter++;
                 }
 
-                if (!_cancelFlag && GARTARO.Common.Settings.Instance.EVRONO)
+                if (!_cancelFlag && OBVEVO.Common.Settings.Instance.EVRONO)
                 {
                     SendLogMessage(string.Concat(ToRomanNumber(processCounter), " Загрузка данных из АБЭДО"));
 
@@ -1451,7 +1451,7 @@ namespace OBVEVO.DataExchange
         /// </summary>
         private void SyncContent()
         {
-            var afmRoot = GARTARO.Common.Settings.Instance.AFMRoot;
+            var afmRoot = OBVEVO.Common.Settings.Instance.AFMRoot;
             var contentSyncPath = _dataTransferSettings.ContentSyncPath;
             log.DebugFormat("Путь до файлового хранилища LORDATEC: {0}", afmRoot);
             log.DebugFormat("Путь до Я.Диска: {0}", contentSyncPath);
@@ -2100,7 +2100,7 @@ namespace OBVEVO.DataExchange
             try
             {
                 DebtorDebtAnalyseBO debts = new DebtorDebtAnalyseBO();
-                DebtorAnalyticsAPI service = new DebtorAnalyticsAPI(GARTARO.Common.Settings.Instance.ALinkAnalytics, "", _dataTransferSettings.Token, null);
+                DebtorAnalyticsAPI service = new DebtorAnalyticsAPI(OBVEVO.Common.Settings.Instance.ALinkAnalytics, "", _dataTransferSettings.Token, null);
            
                 foreach (DataTransferProcedureInfo procedure in _procedureList)
                 {
@@ -2230,7 +2230,7 @@ namespace OBVEVO.DataExchange
             {
                 DebtorDebtAnalyseBO debts = new DebtorDebtAnalyseBO();
                 int maxRevision = debts.GetMaxRevision();
-                DebtorAnalyticsAPI service = new DebtorAnalyticsAPI(GARTARO.Common.Settings.Instance.ALinkAnalytics, "", _dataTransferSettings.Token, null);
+                DebtorAnalyticsAPI service = new DebtorAnalyticsAPI(OBVEVO.Common.Settings.Instance.ALinkAnalytics, "", _dataTransferSettings.Token, null);
                 Dictionary<Guid, AnalyticsModel.DebtAnalyticData> analyticses = service.GetReceivableAnalysesByRevision(maxRevision + 1);
                 if (analyticses != null)
                 {
@@ -2485,7 +2485,7 @@ namespace OBVEVO.DataExchange
             int SHELL_PATH_MAX      = 247;  // максимальная длина пути
             int debtorNameMaxLength = EFRSB_PROCEDURES_DEBTORS; // максимальная длина имени должника
             int pointsForTail       = 3;    // количество символов для хвоста в конце имени
-            int diskRootLen         = GARTARO.Common.Settings.Instance.AConnectedFMRoot.Length;
+            int diskRootLen         = OBVEVO.Common.Settings.Instance.AConnectedFMRoot.Length;
             // A long storage root can make this zero or negative. The check below rejects any
             // value up to pointsForTail.
             int maxFolderNameLen    = SHELL_PATH_MAX - debtorNameMaxLength - diskRootLen;
@@ -2496,7 +2496,7 @@ namespace OBVEVO.DataExchange
                 throw new Exception("Невозможно создать раздел в файловом хранилище");
 
             string managerDebtorsFolder = Data.BO.FileStorageBO.GetManagerFolderName(_dataTransferSettings.ManagerId, null);            
-            managerDebtorsFolder = Path.Combine(GARTARO.Common.Settings.Instance.AConnectedFMRoot, managerDebtorsFolder);
+            managerDebtorsFolder = Path.Combine(OBVEVO.Common.Settings.Instance.AConnectedFMRoot, managerDebtorsFolder);
             if (!Path.IsPathRooted(managerDebtorsFolder))
             {
                 string currentPath = Path.GetDirectoryName(GetType().Assembly.Location);
