@@ -184,6 +184,32 @@ Public Class PartBTests
     End Sub
 
     <Fact>
+    Public Sub DebtAnalysisSendsTheDebtsWithoutRequestAndWritesTheAnalysesReceived()
+        Dim ds As New DeptorsDebtDS()
+        For Each item In {New With {.Name = "ООО Альфа", .Allowed = True}, New With {.Name = "ООО Бета", .Allowed = False}}
+            Dim row = DeptorDebtsBO.NewDeptorsDebtRow(ds)
+            row.manproc_id = _manProcId
+            row.DebitorName = item.Name
+            row.allow_send_to_mimelio = item.Allowed
+            ds.DeptorsDebt.AddDeptorsDebtRow(row)
+            DeptorDebtsBO.Create(ds)
+        Next
+        Dim analyse As New DebtorDebtAnalyseBO()
+        Dim alfa = analyse.GetUnsendedDebtsByManProcId(_manProcId).DeptorsDebt.Single()
+        Assert.Equal("ООО Альфа", alfa.DebitorName)
+        Assert.Equal(0, analyse.GetMaxRevision())
+
+        Dim analyses As New Dictionary(Of Guid, Interop.Mimelio.DebtorAnalytics.Model.DebtAnalyticData) From {
+            {alfa.ID, New Interop.Mimelio.DebtorAnalytics.Model.DebtAnalyticData() With {.Revision = 42, .ShortDescription = "Взыскание возможно", .MimelioPrice = "1500", .MimelioUrl = "http://localhost/a"}},
+            {Guid.NewGuid(), New Interop.Mimelio.DebtorAnalytics.Model.DebtAnalyticData() With {.Revision = 43}}}
+        Assert.Equal("ООО Альфа", analyse.UpdateDebitorDebtAnalyses(analyses).Single().DebitorName)
+        Dim written = DeptorDebtsBO.GetByID(alfa.ID).DeptorsDebt.Single()
+        Assert.Equal("Взыскание возможно", written.analyse_data)
+        Assert.Equal("1500", written.analyse_price)
+        Assert.Equal(42, analyse.GetMaxRevision())
+    End Sub
+
+    <Fact>
     Public Sub DebtorDebtsAreNumberedListedAndRepaidByIncome()
         Dim ds As New DeptorsDebtDS()
         For Each item In {New With {.Name = "ООО Альфа", .Sum = 1000.0, .Excluded = False}, New With {.Name = "ООО Бета", .Sum = 500.0, .Excluded = True}}

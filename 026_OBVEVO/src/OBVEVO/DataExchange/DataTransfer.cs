@@ -2206,7 +2206,7 @@ namespace OBVEVO.DataExchange
             try
             {
                 double summ = debtorsDebt.IsSummNull() ? 0 : debtorsDebt.Summ;
-                double priceSolid = debtorsDebt.Isprice_soldNull() ? 0 : debtorsDebt.price_sold;
+                double priceSolid = debtorsDebt.Isprice_soldNull() ? 0 : (double)debtorsDebt.price_sold;
                 double exactSumm = debtorsDebt.IsExactSummNull() ? 0 : debtorsDebt.ExactSumm;
                 double debtValue = debtorsDebt.IsDebtValueNull() ? 0 : debtorsDebt.DebtValue;
                 double result = summ - priceSolid - exactSumm - debtValue;
