@@ -1893,3 +1893,7 @@ ALTER TABLE ItemList ALTER COLUMN category_id TYPE integer USING NULL,
     ALTER COLUMN bidding_stage_id TYPE integer USING NULL,
     ALTER COLUMN recepient_all TYPE boolean USING recepient_all::boolean,
     ALTER COLUMN recepient_pro TYPE boolean USING recepient_pro::boolean;
+
+-- 026 dt
+-- A loaded EFRSB message the data exchange has made its planning task from (ElrolorAppointmentsBO).
+ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS is_processed boolean NOT NULL DEFAULT false;

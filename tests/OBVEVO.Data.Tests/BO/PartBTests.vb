@@ -184,6 +184,25 @@ Public Class PartBTests
     End Sub
 
     <Fact>
+    Public Sub EfrsbTradeAndMeetingMessagesBecomeTasksOnce()
+        For Each body In {"<Message><Number>101</Number><Auction><Date>2027-03-01T10:00:00</Date><TradeSite>ЭТП Альфа</TradeSite></Auction></Message>",
+                          "<Message><Number>102</Number><Meeting><MeetingDate>2027-03-05T12:00:00</MeetingDate><MeetingSite>Москва</MeetingSite><MeetingForm>очная</MeetingForm></Meeting></Message>",
+                          "<Message><Number>103</Number><Auction><TradeSite>без даты</TradeSite></Auction></Message>"}
+            ElrolorMessagesBO.AddMessage(_deptorId, New OBVEVO.Domain.Efrsb.FedresursMessageRecord() With {.Body = body, .PublishDate = Date.Today})
+        Next
+
+        Dim trade = ElrolorAppointmentsBO.AddTradeAppointments(_manProcId, _deptorId).Single()
+        Assert.Equal(New Date(2027, 3, 1, 11, 0, 0), trade.AppointmentEndDate)
+        Assert.Equal("ЭТП Альфа", trade.Address)
+        Assert.StartsWith("Торги: ", trade.ShortDescription)
+        Dim meeting = ElrolorAppointmentsBO.AddMeetingAppointments(_manProcId, _deptorId).Single()
+        Assert.Equal(CInt(GARTARO.Domain.AppointmentType.EfrsbCreditorMeeting), meeting.Type)
+        Assert.Empty(ElrolorAppointmentsBO.AddTradeAppointments(_manProcId, _deptorId))
+        Assert.Empty(ElrolorAppointmentsBO.AddMeetingAppointments(_manProcId, _deptorId))
+        Assert.Equal(2, AppointmentBO.GetAppoinmentsByManProcID(_manProcId).Appointments.Count)
+    End Sub
+
+    <Fact>
     Public Sub DebtAnalysisSendsTheDebtsWithoutRequestAndWritesTheAnalysesReceived()
         Dim ds As New DeptorsDebtDS()
         For Each item In {New With {.Name = "ООО Альфа", .Allowed = True}, New With {.Name = "ООО Бета", .Allowed = False}}
