@@ -1897,3 +1897,7 @@ ALTER TABLE ItemList ALTER COLUMN category_id TYPE integer USING NULL,
 ALTER TABLE Messages ADD COLUMN IF NOT EXISTS type smallint;
 ALTER TABLE Messages ADD COLUMN IF NOT EXISTS object_date timestamp;
 ALTER TABLE Messages ADD COLUMN IF NOT EXISTS reference_id text;
+
+-- 026 dt
+-- A loaded EFRSB message the data exchange has made its planning task from (ElrolorAppointmentsBO).
+ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS is_processed boolean NOT NULL DEFAULT false;

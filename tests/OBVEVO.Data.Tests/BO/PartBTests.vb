@@ -184,6 +184,51 @@ Public Class PartBTests
     End Sub
 
     <Fact>
+    Public Sub EfrsbTradeAndMeetingMessagesBecomeTasksOnce()
+        For Each body In {"<Message><Number>101</Number><Auction><Date>2027-03-01T10:00:00</Date><TradeSite>ЭТП Альфа</TradeSite></Auction></Message>",
+                          "<Message><Number>102</Number><Meeting><MeetingDate>2027-03-05T12:00:00</MeetingDate><MeetingSite>Москва</MeetingSite><MeetingForm>очная</MeetingForm></Meeting></Message>",
+                          "<Message><Number>103</Number><Auction><TradeSite>без даты</TradeSite></Auction></Message>"}
+            ElrolorMessagesBO.AddMessage(_deptorId, New OBVEVO.Domain.Efrsb.FedresursMessageRecord() With {.Body = body, .PublishDate = Date.Today})
+        Next
+
+        Dim trade = ElrolorAppointmentsBO.AddTradeAppointments(_manProcId, _deptorId).Single()
+        Assert.Equal(New Date(2027, 3, 1, 11, 0, 0), trade.AppointmentEndDate)
+        Assert.Equal("ЭТП Альфа", trade.Address)
+        Assert.StartsWith("Торги: ", trade.ShortDescription)
+        Dim meeting = ElrolorAppointmentsBO.AddMeetingAppointments(_manProcId, _deptorId).Single()
+        Assert.Equal(CInt(GARTARO.Domain.AppointmentType.EfrsbCreditorMeeting), meeting.Type)
+        Assert.Empty(ElrolorAppointmentsBO.AddTradeAppointments(_manProcId, _deptorId))
+        Assert.Empty(ElrolorAppointmentsBO.AddMeetingAppointments(_manProcId, _deptorId))
+        Assert.Equal(2, AppointmentBO.GetAppoinmentsByManProcID(_manProcId).Appointments.Count)
+    End Sub
+
+    <Fact>
+    Public Sub DebtAnalysisSendsTheDebtsWithoutRequestAndWritesTheAnalysesReceived()
+        Dim ds As New DeptorsDebtDS()
+        For Each item In {New With {.Name = "ООО Альфа", .Allowed = True}, New With {.Name = "ООО Бета", .Allowed = False}}
+            Dim row = DeptorDebtsBO.NewDeptorsDebtRow(ds)
+            row.manproc_id = _manProcId
+            row.DebitorName = item.Name
+            row.allow_send_to_mimelio = item.Allowed
+            ds.DeptorsDebt.AddDeptorsDebtRow(row)
+            DeptorDebtsBO.Create(ds)
+        Next
+        Dim analyse As New DebtorDebtAnalyseBO()
+        Dim alfa = analyse.GetUnsendedDebtsByManProcId(_manProcId).DeptorsDebt.Single()
+        Assert.Equal("ООО Альфа", alfa.DebitorName)
+        Assert.Equal(0, analyse.GetMaxRevision())
+
+        Dim analyses As New Dictionary(Of Guid, Interop.Mimelio.DebtorAnalytics.Model.DebtAnalyticData) From {
+            {alfa.ID, New Interop.Mimelio.DebtorAnalytics.Model.DebtAnalyticData() With {.Revision = 42, .ShortDescription = "Взыскание возможно", .MimelioPrice = "1500", .MimelioUrl = "http://localhost/a"}},
+            {Guid.NewGuid(), New Interop.Mimelio.DebtorAnalytics.Model.DebtAnalyticData() With {.Revision = 43}}}
+        Assert.Equal("ООО Альфа", analyse.UpdateDebitorDebtAnalyses(analyses).Single().DebitorName)
+        Dim written = DeptorDebtsBO.GetByID(alfa.ID).DeptorsDebt.Single()
+        Assert.Equal("Взыскание возможно", written.analyse_data)
+        Assert.Equal("1500", written.analyse_price)
+        Assert.Equal(42, analyse.GetMaxRevision())
+    End Sub
+
+    <Fact>
     Public Sub DebtorDebtsAreNumberedListedAndRepaidByIncome()
         Dim ds As New DeptorsDebtDS()
         For Each item In {New With {.Name = "ООО Альфа", .Sum = 1000.0, .Excluded = False}, New With {.Name = "ООО Бета", .Sum = 500.0, .Excluded = True}}
