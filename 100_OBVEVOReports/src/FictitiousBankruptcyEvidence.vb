@@ -22,7 +22,7 @@ Public Class FictitiousBankruptcyEvidence
         Dim retval As New StringBuilder()
         ' The court name is declined into the dative case for the opening phrase. Later
         ' sentences insert judgeName undeclined.
-        Dim catedJudgeName = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(judgeName, Declension.Padezh.Dative)
+        Dim catedJudgeName = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(judgeName, OBVEVO.Domain.Declension.Padezh.Dative)
 
         ' A nonzero beginFoundation selects the "Определением" wording; zero selects
         ' "Решением".

@@ -333,15 +333,15 @@ Public Class MasterDialogs
                     ' An individual is addressed by full name in the dative. Any other contact
                     ' type gets "Руководителю" followed by the name in the genitive.
                     If director.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
-                        SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(director.ContactFullName, Declension.Padezh.Dative))
+                        SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(director.ContactFullName, OBVEVO.Domain.Declension.Padezh.Dative))
                     Else
-                        SetRowValue(dr1, "Руководителю " + Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(director.ContactFullName, Declension.Padezh.Genitive))
+                        SetRowValue(dr1, "Руководителю " + Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(director.ContactFullName, OBVEVO.Domain.Declension.Padezh.Genitive))
                     End If
 
                 End If
             ElseIf dn.Split(SepChar)(0) = type AndAlso dn.IndexOf("rpname" & tail) > -1 Then
                 ' An rpname field gets the contact's full name in the genitive.
-                SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(CType(ContactBO.GetById(CType(selectedId, Guid), Nothing, Nothing).Contact.Rows(0), ContactDS.ContactRow).ContactFullName, Declension.Padezh.Genitive))
+                SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(CType(ContactBO.GetById(CType(selectedId, Guid), Nothing, Nothing).Contact.Rows(0), ContactDS.ContactRow).ContactFullName, OBVEVO.Domain.Declension.Padezh.Genitive))
 
             ElseIf dn.Split(SepChar)(0) = "creditor" AndAlso dn.IndexOf("claims" & tail) > -1 Then
 
@@ -407,16 +407,16 @@ Public Class MasterDialogs
                                         ' genitive, dative, accusative. A field with none of them
                                         ' gets the name unchanged.
                                         If (dn.IndexOf("name_tv_p" & tail) > -1) Then
-                                            SetRowValue(dr1, CStr(IIf(IsEditNameByFormRule, Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(DebitorName, Declension.Padezh.Ablative, IsFemaleName), Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DebitorName, Declension.Padezh.Ablative))))
+                                            SetRowValue(dr1, CStr(IIf(IsEditNameByFormRule, Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(DebitorName, OBVEVO.Domain.Declension.Padezh.Ablative, IsFemaleName), Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DebitorName, OBVEVO.Domain.Declension.Padezh.Ablative))))
 
                                         ElseIf (dn.IndexOf("name_r_p" & tail) > -1) Then
-                                            SetRowValue(dr1, CStr(IIf(IsEditNameByFormRule, Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(DebitorName, Declension.Padezh.Genitive, IsFemaleName), Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DebitorName, Declension.Padezh.Genitive))))
+                                            SetRowValue(dr1, CStr(IIf(IsEditNameByFormRule, Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(DebitorName, OBVEVO.Domain.Declension.Padezh.Genitive, IsFemaleName), Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DebitorName, OBVEVO.Domain.Declension.Padezh.Genitive))))
 
                                         ElseIf (dn.IndexOf("name_dat_p" & tail) > -1) Then
-                                            SetRowValue(dr1, CStr(IIf(IsEditNameByFormRule, Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(DebitorName, Declension.Padezh.Dative, IsFemaleName), Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DebitorName, Declension.Padezh.Dative))))
+                                            SetRowValue(dr1, CStr(IIf(IsEditNameByFormRule, Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(DebitorName, OBVEVO.Domain.Declension.Padezh.Dative, IsFemaleName), Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DebitorName, OBVEVO.Domain.Declension.Padezh.Dative))))
 
                                         ElseIf (dn.IndexOf("name_v_p" & tail) > -1) Then
-                                            SetRowValue(dr1, CStr(IIf(IsEditNameByFormRule, Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(DebitorName, Declension.Padezh.Accusative, IsFemaleName), Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DebitorName, Declension.Padezh.Accusative))))
+                                            SetRowValue(dr1, CStr(IIf(IsEditNameByFormRule, Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(DebitorName, OBVEVO.Domain.Declension.Padezh.Accusative, IsFemaleName), Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DebitorName, OBVEVO.Domain.Declension.Padezh.Accusative))))
 
                                         Else
                                             SetRowValue(dr1, DebitorName)
@@ -472,13 +472,13 @@ Public Class MasterDialogs
                     ' The nominative form is stored first and replaced when a case suffix is
                     ' present.
                     If dn.IndexOf("document_reason_r_p" & tail) > -1 Then
-                        SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dr.debt_document_reason, Declension.Padezh.Genitive))
+                        SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dr.debt_document_reason, OBVEVO.Domain.Declension.Padezh.Genitive))
 
                     ElseIf dn.IndexOf("document_reason_dat_p" & tail) > -1 Then
-                        SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dr.debt_document_reason, Declension.Padezh.Dative))
+                        SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dr.debt_document_reason, OBVEVO.Domain.Declension.Padezh.Dative))
 
                     ElseIf dn.IndexOf("document_reason_tv_p" & tail) > -1 Then
-                        SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dr.debt_document_reason, Declension.Padezh.Ablative))
+                        SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dr.debt_document_reason, OBVEVO.Domain.Declension.Padezh.Ablative))
 
                     End If
                 End If
@@ -553,11 +553,11 @@ Public Class MasterDialogs
                     End If
                     If dn.IndexOf("collection_case_court_tvor" & tail) > -1 Then
                         If courtData.CourtTitle.Equals(String.Empty) = False Then
-                            SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(courtData.CourtTitle, Declension.Padezh.Ablative))
+                            SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(courtData.CourtTitle, OBVEVO.Domain.Declension.Padezh.Ablative))
                         End If
                     ElseIf dn.IndexOf("collection_case_court_rod" & tail) > -1 Then
                         If courtData.CourtTitle.Equals(String.Empty) = False Then
-                            SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(courtData.CourtTitle, Declension.Padezh.Genitive))
+                            SetRowValue(dr1, Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(courtData.CourtTitle, OBVEVO.Domain.Declension.Padezh.Genitive))
                         End If
                     End If
                 End If
@@ -595,12 +595,12 @@ Public Class MasterDialogs
 
                         If nominative Then
                             If (Not String.IsNullOrEmpty(executiveDocumentsData.NameOfTheBailiff)) Then
-                                dr1(5) = Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(executiveDocumentsData.NameOfTheBailiff, Declension.Padezh.Genitive, IsFemaleNameFIO)
+                                dr1(5) = Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(executiveDocumentsData.NameOfTheBailiff, OBVEVO.Domain.Declension.Padezh.Genitive, IsFemaleNameFIO)
 
                             End If
                         ElseIf dative Then
                             If (Not String.IsNullOrEmpty(executiveDocumentsData.NameOfTheBailiff)) Then
-                                dr1(5) = Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(executiveDocumentsData.NameOfTheBailiff, Declension.Padezh.Dative, IsFemaleNameFIO)
+                                dr1(5) = Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(executiveDocumentsData.NameOfTheBailiff, OBVEVO.Domain.Declension.Padezh.Dative, IsFemaleNameFIO)
                             End If
                         End If
 
@@ -630,9 +630,9 @@ Public Class MasterDialogs
                 Dim pro As Global.GARTARO.Subsidiary.Data.ProsecutionFull = (New Global.GARTARO.Subsidiary.Data.BO.ProsecutionBO(DB.g_Connection, _ManProcId)).GetAllProsecutionsFull().FirstOrDefault(Function(p) (p.ControlPersons.Count = 1) AndAlso (p.ControlPersons(0).Contact.ContactId = CType(selectedId, Guid?)))
 
                 Dim contactname As String = ContactBO.GetContactName(CType(selectedId, Guid), True, True)
-                Dim contactname_rp As String = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Declension.Padezh.Genitive)
-                Dim contactname_vp As String = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Declension.Padezh.Accusative)
-                Dim contactname_tp As String = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Declension.Padezh.Ablative)
+                Dim contactname_rp As String = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, OBVEVO.Domain.Declension.Padezh.Genitive)
+                Dim contactname_vp As String = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, OBVEVO.Domain.Declension.Padezh.Accusative)
+                Dim contactname_tp As String = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, OBVEVO.Domain.Declension.Padezh.Ablative)
 
                 Dim contact As ContactDS.ContactRow = ContactBO.GetById(CType(selectedId, Guid), Nothing, Nothing).Contact(0)
                 ' This underscore line appears in the document when the contact has no INN.
@@ -657,7 +657,7 @@ Public Class MasterDialogs
                 s.AppendFormat("<isNotKDL>" & isNotKDL.ToString() & "</isNotKDL>\r\n")
                 If pro IsNot Nothing Then
                     Dim control As Global.GARTARO.Subsidiary.Data.ControlPerson = pro.ControlPersons(0)
-                    s.AppendFormat("<controltype>" & Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(control.ControlType, Declension.Padezh.Ablative) & "</controltype>\r\n")
+                    s.AppendFormat("<controltype>" & Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(control.ControlType, OBVEVO.Domain.Declension.Padezh.Ablative) & "</controltype>\r\n")
 
                     Dim start_control_date As String = "__.__.____ г."
                     start_control_date = control.StartControlDate.ToShortDateString() & " г. "

@@ -815,7 +815,7 @@ Namespace BO
               buf.Append(LastAssembly.assembly_date.ToString("dd.MM.yyyy HH:mm"))
               ' For types not listed, only the date and time are printed.
               Select Case LastAssembly.type
-                Case OBVEVO.Data.BO.AssemblyType.CommetteCreditors
+                Case OBVEVO.Data.BO.AssemblyType.Committee
                   buf.Append(", комитет кредиторов")
                   If LastAssembly.is_absentee Then
                     buf.Append(" (заочное)")
@@ -823,7 +823,7 @@ Namespace BO
                     buf.Append(" (очное)")
                   End If
 
-                Case OBVEVO.Data.BO.AssemblyType.GeneralMeetingWorkers
+                Case OBVEVO.Data.BO.AssemblyType.Workers
                   buf.Append(", собрание работников")
                   If LastAssembly.is_absentee Then
                     buf.Append(" (заочное)")
@@ -832,8 +832,8 @@ Namespace BO
                   End If
 
                 ' Partners' and shareholders' meetings print the same label.
-                Case OBVEVO.Data.BO.AssemblyType.GeneralPartnersMeeting, _
-                     OBVEVO.Data.BO.AssemblyType.GeneralShareholdersMeeting
+                Case OBVEVO.Data.BO.AssemblyType.Builders, _
+                     OBVEVO.Data.BO.AssemblyType.BuilderCreditors
                   buf.Append(", собрание дольщиков")
                   If LastAssembly.is_absentee Then
                     buf.Append(" (заочное)")
@@ -841,7 +841,7 @@ Namespace BO
                     buf.Append(" (очное)")
                   End If
 
-                Case OBVEVO.Data.BO.AssemblyType.MeetingCreditors
+                Case OBVEVO.Data.BO.AssemblyType.Creditors
                   buf.Append(", собрание кредиторов")
                   If LastAssembly.is_absentee Then
                     buf.Append(" (заочное)")
@@ -1794,7 +1794,7 @@ Namespace BO
           AppendChildNode(xmlDoc, node, "RecordNumber", CType(rows.IndexOf(rowsRow) + 1, String))
           ' The stored type and status codes are printed as their descriptions from the
           ' TypeRequest and StatusRequest code maps.
-          AppendChildNode(xmlDoc, node, "type", Common.CS.DataMap.CodeAndDescriptionAttribute.GetDescriptionByCode(rowsRow.type, GetType(TypeRequest)))
+          AppendChildNode(xmlDoc, node, "type", Common.CS.DataMap.CodeAndDescriptionAttribute.GetDescriptionByCode(rowsRow.type, GetType(OBVEVO.UIBase.TypeRequest)))
 
           If Not rowsRow.IsnameNull Then
             AppendChildNode(xmlDoc, node, "name", rowsRow.name)
@@ -1806,7 +1806,7 @@ Namespace BO
             AppendChildNode(xmlDoc, node, "ogrn", rowsRow.ogrn)
           End If
           If Not rowsRow.IsstatusNull Then
-            AppendChildNode(xmlDoc, node, "status", Common.CS.DataMap.CodeAndDescriptionAttribute.GetDescriptionByCode(CType(rowsRow.status, String), GetType(StatusRequest)))
+            AppendChildNode(xmlDoc, node, "status", Common.CS.DataMap.CodeAndDescriptionAttribute.GetDescriptionByCode(CType(rowsRow.status, String), GetType(OBVEVO.UIBase.StatusRequest)))
           End If
           If Not rowsRow.Isdate_startNull Then
             AppendChildNode(xmlDoc, node, "date_start", rowsRow.date_start.ToString())
