@@ -364,7 +364,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             // zero payment does not count.
             bool IsPaidClaim(CreditorRegistryDS.CreditorClaimRow claimRow)
             {
-                return claimRow.status == (byte)GARTARO.Domain.CreditorClaimStatus.Погашено &&
+                return claimRow.status == (byte)OBVEVO.Data.DBCommon.CreditorClaimStatus.Excluded &&
                        dataBuffer.GetSumPaid(claimRow.claim_id) > decimal.Zero;
             }
 
@@ -401,7 +401,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
                 // When every live claim is either a non-root revision or closed, the row survives
                 // only if at least one closed claim has a positive paid sum.
-                if (!claims.Any(claim => claim.claim_id == claim.root_id && claim.status != (byte)GARTARO.Domain.CreditorClaimStatus.Погашено))
+                if (!claims.Any(claim => claim.claim_id == claim.root_id && claim.status != (byte)OBVEVO.Data.DBCommon.CreditorClaimStatus.Excluded))
                 {
                     if (!claims.Any(claim => IsPaidClaim(claim)))
                     {
@@ -431,7 +431,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             // is taken as of that assembly's date.
             var sum = decimal.MinusOne;
 
-            var firstAssembly = AssemblyBO.GetFirstDoneOrIncompleteAssembly(manProcRow.manproc_id, AssemblyType.Собрание);
+            var firstAssembly = AssemblyBO.GetFirstDoneOrIncompleteAssembly(manProcRow.manproc_id, AssemblyType.Creditors);
             if (firstAssembly.Assembly.Count > 0)
             {
                 var firstAssemblyRow = firstAssembly.Assembly[0];
@@ -549,7 +549,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             }
 
             // A closed claim contributes what was paid on it instead of its declared sum.
-            if (!claimRow.IsstatusNull() && claimRow.status == (byte)CreditorClaimStatus.Погашено)
+            if (!claimRow.IsstatusNull() && claimRow.status == (byte)OBVEVO.Data.DBCommon.CreditorClaimStatus.Excluded)
                 return buffer.GetSumPaid(claimRow.claim_id);
 
             return claimRow.claim_sum;
