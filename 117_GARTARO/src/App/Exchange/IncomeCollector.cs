@@ -22,7 +22,7 @@ namespace App.Exchange
         {
             var incomes = new List<Поступление>();
 
-            var accounts = AccountBO.GetByGroupAndManprocId(manProcId, AccountingGroupsEnum.MainAccount, null);
+            var accounts = AccountBO.GetByGroupAndManprocId(manProcId, AccountingGroupsEnum.DebtorsFounds, null);
             if (accounts.Account.Count > 0)
             {
                 var transactions = AccountTransactionBO.GetIncomesTransferIsConfirmed(manProcId, accounts.Account[0].account_id).AccountingAll;
@@ -77,7 +77,7 @@ namespace App.Exchange
         {
             var incomes = new List<Поступление>();
 
-            var account = dataBuffer.GetAccountByGroup(AccountingGroupsEnum.MainAccount);
+            var account = dataBuffer.GetAccountByGroup(AccountingGroupsEnum.DebtorsFounds);
             if (account == null)
             {
                 return incomes.ToArray();
