@@ -341,6 +341,10 @@ Partial Public Class InternalDS
         
         Private columntransaction_type As System.Data.DataColumn
         
+        Private columnis_outcome_on_procedure As System.Data.DataColumn
+        
+        Private columnnotes As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "AccountingAll"
@@ -454,6 +458,18 @@ Partial Public Class InternalDS
             End Get
         End Property
         
+        Public ReadOnly Property is_outcome_on_procedureColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnis_outcome_on_procedure
+            End Get
+        End Property
+        
+        Public ReadOnly Property notesColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnnotes
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As AccountingAllRow
             Get
                 Return CType(Me.Rows(index),AccountingAllRow)
@@ -472,9 +488,9 @@ Partial Public Class InternalDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddAccountingAllRow(ByVal _subcategory As String, ByVal account_id As System.Guid, ByVal amount As Decimal, ByVal balance As Decimal, ByVal category As String, ByVal deptor_account_id As System.Guid, ByVal docnum As String, ByVal income_is_confirmed As Boolean, ByVal outcome_is_confirmed As Boolean, ByVal payer As String, ByVal payment_date As Date, ByVal transaction_date As Date, ByVal transaction_type As Integer) As AccountingAllRow
+        Public Overloads Function AddAccountingAllRow(ByVal _subcategory As String, ByVal account_id As System.Guid, ByVal amount As Decimal, ByVal balance As Decimal, ByVal category As String, ByVal deptor_account_id As System.Guid, ByVal docnum As String, ByVal income_is_confirmed As Boolean, ByVal outcome_is_confirmed As Boolean, ByVal payer As String, ByVal payment_date As Date, ByVal transaction_date As Date, ByVal transaction_type As Integer, ByVal is_outcome_on_procedure As Boolean, ByVal notes As String) As AccountingAllRow
             Dim rowAccountingAllRow As AccountingAllRow = CType(Me.NewRow,AccountingAllRow)
-            rowAccountingAllRow.ItemArray = New Object() {_subcategory, account_id, amount, balance, category, deptor_account_id, docnum, income_is_confirmed, outcome_is_confirmed, payer, payment_date, transaction_date, transaction_type}
+            rowAccountingAllRow.ItemArray = New Object() {_subcategory, account_id, amount, balance, category, deptor_account_id, docnum, income_is_confirmed, outcome_is_confirmed, payer, payment_date, transaction_date, transaction_type, is_outcome_on_procedure, notes}
             Me.Rows.Add(rowAccountingAllRow)
             Return rowAccountingAllRow
         End Function
@@ -502,6 +518,8 @@ Partial Public Class InternalDS
             Me.columnpayment_date = Me.Columns("payment_date")
             Me.columntransaction_date = Me.Columns("transaction_date")
             Me.columntransaction_type = Me.Columns("transaction_type")
+            Me.columnis_outcome_on_procedure = Me.Columns("is_outcome_on_procedure")
+            Me.columnnotes = Me.Columns("notes")
         End Sub
         
         Private Sub InitClass()
@@ -531,6 +549,10 @@ Partial Public Class InternalDS
             Me.Columns.Add(Me.columntransaction_date)
             Me.columntransaction_type = New System.Data.DataColumn("transaction_type", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntransaction_type)
+            Me.columnis_outcome_on_procedure = New System.Data.DataColumn("is_outcome_on_procedure", GetType(Boolean), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnis_outcome_on_procedure)
+            Me.columnnotes = New System.Data.DataColumn("notes", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnnotes)
         End Sub
         
         Public Function NewAccountingAllRow() As AccountingAllRow
@@ -758,6 +780,32 @@ Partial Public Class InternalDS
             End Set
         End Property
         
+        Public Property is_outcome_on_procedure() As Boolean
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccountingAll.is_outcome_on_procedureColumn),Boolean)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccountingAll.is_outcome_on_procedureColumn) = value
+            End Set
+        End Property
+        
+        Public Property notes() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccountingAll.notesColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccountingAll.notesColumn) = value
+            End Set
+        End Property
+        
         Public Function Is_subcategoryNull() As Boolean
             Return Me.IsNull(Me.tableAccountingAll._subcategoryColumn)
         End Function
@@ -860,6 +908,22 @@ Partial Public Class InternalDS
         
         Public Sub Settransaction_typeNull()
             Me(Me.tableAccountingAll.transaction_typeColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isis_outcome_on_procedureNull() As Boolean
+            Return Me.IsNull(Me.tableAccountingAll.is_outcome_on_procedureColumn)
+        End Function
+        
+        Public Sub Setis_outcome_on_procedureNull()
+            Me(Me.tableAccountingAll.is_outcome_on_procedureColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function IsnotesNull() As Boolean
+            Return Me.IsNull(Me.tableAccountingAll.notesColumn)
+        End Function
+        
+        Public Sub SetnotesNull()
+            Me(Me.tableAccountingAll.notesColumn) = System.Convert.DBNull
         End Sub
     End Class
     
