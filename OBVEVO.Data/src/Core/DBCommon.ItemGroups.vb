@@ -147,6 +147,15 @@ Partial Module DBCommon
         AdditionalDocumentation = 66
         <CodeAndDescription("AdditionalMaterials", "Дополнительные материалы")>
         AdditionalMaterials = 67
+        ''' <summary>
+        ''' The groups the report of a citizen's estate (117 AssetReportBuilder) leaves out of the estate's
+        ''' groups (the citizen's own property root) and reports without units (movement expenses); no
+        ''' system row stands for them in the schema.
+        ''' </summary>
+        <CodeAndDescription("PERSONAL", "Имущество гражданина")>
+        PERSONAL = 68
+        <CodeAndDescription("MOVEMENT_EXPENSES", "Расходы на перемещение")>
+        MOVEMENT_EXPENSES = 69
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
