@@ -156,6 +156,22 @@ Partial Module DBCommon
         PERSONAL = 68
         <CodeAndDescription("MOVEMENT_EXPENSES", "Расходы на перемещение")>
         MOVEMENT_EXPENSES = 69
+        ''' <summary>
+        ''' The subgroups of a citizen's movable and real property whose excluded items 117's
+        ''' ExcludedItemsReportBuilder describes with year and quantity, or with the real-estate data;
+        ''' no system row stands for them in the schema.
+        ''' </summary>
+        Вода_надводная = 70
+        Вода_подводная = 71
+        Самоходные_машины_и_прицепы_к_ним_Прочее = 72
+        Спецтехника = 73
+        Транспорт_легковой = 74
+        Транспорт_спец = 75
+        Транспорт_грузовой = 76
+        Здание_сооружение = 77
+        Земельный_участок = 78
+        Жилое = 79
+        Помещение = 80
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
