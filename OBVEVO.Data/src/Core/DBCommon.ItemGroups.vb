@@ -172,6 +172,9 @@ Partial Module DBCommon
         Земельный_участок = 78
         Жилое = 79
         Помещение = 80
+        ''' <summary>The property complex the citizen's property report files as real estate (117 PersonalPropertyData); no system row stands for it in the schema.</summary>
+        <CodeAndDescription("PropertyComplex", "Имущественный комплекс")>
+        PropertyComplex = 81
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>

@@ -139,7 +139,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                                   string name = item.name;
                                   double cost = item.price_estimation;
                                   // денежные средства и счета
-                                  if (item.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets) || item.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.BankAccounts))
+                                  if (item.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets) || item.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.BankDepositeAccounts))
                                   {
                                     // This is an exact, case-sensitive match against "рубль". Any
                                     // other spelling is treated as a foreign currency, and the
@@ -323,7 +323,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
               string name = item.name;
               double cost = item.price_estimation;
               // денежные средства и счета
-              if (item.group_id == OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.CashAssets) || item.group_id == OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.BankAccounts))
+              if (item.group_id == OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.CashAssets) || item.group_id == OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.BankDepositeAccounts))
               {
                   // Same case-sensitive "рубль" test as above. Anything else counts as foreign
                   // currency and stays out of the overall total.
@@ -619,7 +619,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             category = "Недвижимое имущество"; break;
         case DBCommon.SystemItemGroups.Movable:
         // Securities from the item list are filed as movables, not under the securities category.
-        case DBCommon.SystemItemGroups.Security:
+        case DBCommon.SystemItemGroups.OtherSecurities:
             category = "Движимое имущество"; break;
         case DBCommon.SystemItemGroups.CashAssets:
             category = "Денежные средства"; break;// Денежные средства

@@ -104,4 +104,20 @@ namespace GARTARO.ReportPreviewPersonal.Report.Models
         public string НаименованиеКредитора { get; set; } = string.Empty;
         public string Цена { get; set; } = string.Empty;
     }
+
+    // The citizen's property values: the individuals' data collection leaves a value unset (null) where
+    // neither the manager nor the appraiser gave one and sums them null-aware, unlike
+    // GARTARO.Data.CS's classes of the same name.
+    public class СтоимостьОбъектаИГ
+    {
+        public double? Стоимость_от_АУ { get; set; }
+        public double? Стоимость_от_оценщика { get; set; }
+    }
+
+    public class СведенияОСтоимостиИГ
+    {
+        public string Валюта { get; set; }
+        public СтоимостьОбъектаИГ Включается { get; set; }
+        public СтоимостьОбъектаИГ Исключается { get; set; }
+    }
 }
