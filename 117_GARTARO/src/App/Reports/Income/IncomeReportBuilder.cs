@@ -28,7 +28,7 @@ namespace App.Reports.Income
 				= new List < GARTARO.ReportPreviewPersonal.Report.Models.Поступление > ();
 
             OBVEVO.Data.AccountDS account = AccountBO.GetByGroupAndManprocId(manproc_id,
-                GARTARO.Domain.AccountingGroupsEnum.ALL, null);
+                GARTARO.Domain.AccountingGroupsEnum.DebtorsFounds, null);
             // When no account exists for the procedure, the result is empty. Only the first
             // account returned is used.
             if(account.Account.Count > 0)
@@ -94,9 +94,9 @@ namespace App.Reports.Income
 			List < GARTARO.ReportPreviewPersonal.Report.Models.Поступление > result_Поступление_List
 				= new List < GARTARO.ReportPreviewPersonal.Report.Models.Поступление > ();
 
-            // Same output as BuildIncomes, using the buffer's account for the ALL group. When the
+            // Same output as BuildIncomes, using the buffer's account of the main (DebtorsFounds) group. When the
             // buffer has no such account, an empty array is returned.
-            OBVEVO.Data.AccountDS.AccountRow account = dataBuffer.GetAccountByGroup(GARTARO.Domain.AccountingGroupsEnum.ALL);
+            OBVEVO.Data.AccountDS.AccountRow account = dataBuffer.GetAccountByGroup(GARTARO.Domain.AccountingGroupsEnum.DebtorsFounds);
             if (account == null)
                 return result_Поступление_List.ToArray();
 
