@@ -7,6 +7,8 @@ using Newtonsoft.Json;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using GARTARO.Data.CS.CreditorMeeting;
+using OBVEVO.Model.Assembly;
+using AgendaItem = OBVEVO.Model.Assembly.AgendaItem;
 using OBVEVO.Domain.CreditorMeetings;
 using OBVEVO.Domain.CreditorMeetings.Agenda;
 using OBVEVO.Domain.CreditorMeetings.Claim;
@@ -46,7 +48,7 @@ namespace App.Payments
             DateTime? reportDate = null)
         {
             // If the type lookup for the procedure's assembly throws, creditor meetings fall back
-            // to AssemblyType.Creditor, so the report still builds.
+            // to AssemblyType.Creditors, so the report still builds.
             AssemblyType creditorType;
             try
             {
@@ -54,15 +56,15 @@ namespace App.Payments
             }
             catch
             {
-                creditorType = AssemblyType.Creditor;
+                creditorType = AssemblyType.Creditors;
             }
 
             return new Собрания
             {
                 Собрания_кредиторов = GetMeetingReports(procedure, debtor, creditorType, reportDate).ToArray(),
-                Собрания_комитета = GetMeetingReports(procedure, debtor, AssemblyType.CreditorCommittee, reportDate).ToArray(),
-                Собрания_работников = GetMeetingReports(procedure, debtor, AssemblyType.Worker, reportDate).ToArray(),
-                Собрания_участников_строительства = GetMeetingReports(procedure, debtor, AssemblyType.DebtorWithObject, reportDate).ToArray()
+                Собрания_комитета = GetMeetingReports(procedure, debtor, AssemblyType.Committee, reportDate).ToArray(),
+                Собрания_работников = GetMeetingReports(procedure, debtor, AssemblyType.Workers, reportDate).ToArray(),
+                Собрания_участников_строительства = GetMeetingReports(procedure, debtor, AssemblyType.Builders, reportDate).ToArray()
             };
         }
 
@@ -73,13 +75,13 @@ namespace App.Payments
         public static Собрания CreateReportFromBuffer(ManagerReportPreviewDataBuffer buffer, DateTime? reportDate = null)
         {
 
-            AssemblyType creditorType = AssemblyType.Creditor;
+            AssemblyType creditorType = AssemblyType.Creditors;
             if (buffer.ManagerProcedureRow.Isassembly_idNull() == false)
             {
                 AssemblyDS.AssemblyRow assembly = buffer.GetAssembly(buffer.ManagerProcedureRow.assembly_id);
                 if (assembly != null)
                 {
-                    creditorType = AssemblyBO.GetAssemblyType(assembly);
+                    creditorType = AssemblyBO.GetAssemblyType(assembly.assembly_id);
                 }
 
             }
@@ -89,9 +91,9 @@ namespace App.Payments
                 Собрания_кредиторов = GetMeetingReports(buffer, creditorType, reportDate).ToArray(),
                 Собрания_комитета = GetMeetingReports(
                     buffer,
-                    AssemblyType.CreditorCommittee, reportDate).ToArray(),
-                Собрания_работников = GetMeetingReports(buffer, AssemblyType.Worker, reportDate).ToArray(),
-                Собрания_участников_строительства = GetMeetingReports(buffer, AssemblyType.DebtorWithObject, reportDate).ToArray()
+                    AssemblyType.Committee, reportDate).ToArray(),
+                Собрания_работников = GetMeetingReports(buffer, AssemblyType.Workers, reportDate).ToArray(),
+                Собрания_участников_строительства = GetMeetingReports(buffer, AssemblyType.Builders, reportDate).ToArray()
             };
         }
 
@@ -108,7 +110,7 @@ namespace App.Payments
         {
             string managerName;
 
-            IOrderedEnumerable<AssemblyDS.AssemblyRow> assemblies = AssemblyBO
+            IEnumerable<AssemblyDS.AssemblyRow> assemblies = AssemblyBO
                 .GetByManProcIDByType(procedure.manproc_id, assemblyType)
                 .Assembly
                 .AsEnumerable()
@@ -200,10 +202,10 @@ namespace App.Payments
                             {
                                 switch (initiator.InitiatorType)
                                 {
-                                    case InitiatorType.Committee:
+                                    case InitiatorType.CommCreditors:
                                         return
                                             "комитета кредиторов";
-                                    case InitiatorType.Creditor:
+                                    case InitiatorType.CreditorPerson:
                                         return
                                             GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName
                                                 .GetFIOToPadezh(initiator.LastName
@@ -213,7 +215,7 @@ namespace App.Payments
                                                     , !(initiator.Sex ?? false));
                                     // Unknown initiators prefer the short name and fall back to
                                     // the full name when the short one is null or empty.
-                                    case InitiatorType.Unknown:
+                                    case InitiatorType.CreditorCompany:
                                         return
                                             !string.IsNullOrEmpty(initiator.ShortName)
                                                 ? initiator.ShortName
@@ -238,49 +240,49 @@ namespace App.Payments
                                             {
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .Bankrupt:
+                                                        .CompetitiveProceedings:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .OrganizationBankrupt:
+                                                        .CompetitiveProceedingsNew:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .OrganizationLiquidation:
+                                                        .AbsentDebtor:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .BankruptLiquidation:
+                                                        .AbsentDebtorNew:
                                                     managerRole =
                                                         "конкурсного управляющего";
 
                                                     break;
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .ExternalObservation:
+                                                        .Observation:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .BankruptUnderObservation:
+                                                        .ObservationNew:
                                                     managerRole =
                                                         "временного управляющего";
 
                                                     break;
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .FinancialBodyReorganize:
+                                                        .ExternalManagement:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .OrganizationFinancialBodyReorganize:
+                                                        .ExternalManagementNew:
                                                     managerRole =
                                                         "внешнего управляющего";
 
                                                     break;
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .Person:
+                                                        .DebtRestructuring:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .Ip:
+                                                        .PropertyRealization:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .NotSro:
+                                                        .DeceasedDebtor:
                                                     managerRole =
                                                         "финансового управляющего";
 
@@ -305,8 +307,8 @@ namespace App.Payments
 
                 // Non-creditor meetings always appear in table 4.2. Creditor meetings appear only
                 // when the row asks for it.
-                bool showInTable = assemblyType != AssemblyType.Creditor;
-                if (assemblyType == AssemblyType.Creditor && row.show_in_manager_report)
+                bool showInTable = assemblyType != AssemblyType.Creditors;
+                if (assemblyType == AssemblyType.Creditors && row.show_in_manager_report)
                 {
                     showInTable = true;
                 }
@@ -316,7 +318,7 @@ namespace App.Payments
                 {
                     // Checking CreditorMeetingByInitiative here is reached only when this method
                     // is called with that type. CreateReport never passes it.
-                    if (assemblyType == AssemblyType.Creditor || assemblyType == AssemblyType.CreditorMeetingByInitiative)
+                    if (assemblyType == AssemblyType.Creditors || assemblyType == AssemblyType.BuilderCreditors)
                     {
                         Собрание participantMeeting = new Собрание
                         {
@@ -374,7 +376,7 @@ namespace App.Payments
                 };
                 // Only worker meetings carry newspaper announcement data. Missing values become
                 // empty strings.
-                if (assemblyType == AssemblyType.Worker)
+                if (assemblyType == AssemblyType.Workers)
                 {
                     meeting.Номер_газеты = adapter.номерГазеты == null
                         ? string.Empty
@@ -467,10 +469,10 @@ namespace App.Payments
                             {
                                 switch (initiator.InitiatorType)
                                 {
-                                    case InitiatorType.Committee:
+                                    case InitiatorType.CommCreditors:
                                         return
                                             "комитета кредиторов";
-                                    case InitiatorType.Creditor:
+                                    case InitiatorType.CreditorPerson:
                                         return
                                             GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName
                                                 .GetFIOToPadezh(initiator.LastName
@@ -478,7 +480,7 @@ namespace App.Payments
                                                     , initiator.MiddleName
                                                     , Padezh.Dative
                                                     , !(initiator.Sex ?? false));
-                                    case InitiatorType.Unknown:
+                                    case InitiatorType.CreditorCompany:
                                         return
                                             !string.IsNullOrEmpty(initiator.ShortName)
                                                 ? initiator.ShortName
@@ -506,49 +508,49 @@ namespace App.Payments
                                             {
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .Bankrupt:
+                                                        .CompetitiveProceedings:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .OrganizationBankrupt:
+                                                        .CompetitiveProceedingsNew:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .OrganizationLiquidation:
+                                                        .AbsentDebtor:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .BankruptLiquidation:
+                                                        .AbsentDebtorNew:
                                                     managerRole =
                                                         "конкурсного управляющего";
 
                                                     break;
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .ExternalObservation:
+                                                        .Observation:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .BankruptUnderObservation:
+                                                        .ObservationNew:
                                                     managerRole =
                                                         "временного управляющего";
 
                                                     break;
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .FinancialBodyReorganize:
+                                                        .ExternalManagement:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .OrganizationFinancialBodyReorganize:
+                                                        .ExternalManagementNew:
                                                     managerRole =
                                                         "внешнего управляющего";
 
                                                     break;
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .Person:
+                                                        .DebtRestructuring:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .Ip:
+                                                        .PropertyRealization:
                                                 case
                                                     DBCommon.ManagerProcedureType
-                                                        .NotSro:
+                                                        .DeceasedDebtor:
                                                     managerRole =
                                                         "финансового управляющего";
 
@@ -566,15 +568,15 @@ namespace App.Payments
                     }
                 }
 
-                bool showInTable = assemblyType != AssemblyType.Creditor;
-                if (assemblyType == AssemblyType.Creditor && row.show_in_manager_report)
+                bool showInTable = assemblyType != AssemblyType.Creditors;
+                if (assemblyType == AssemblyType.Creditors && row.show_in_manager_report)
                 {
                     showInTable = true;
                 }
 
                 if (buffer.ManagerProcedureType ==
                         DBCommon.ManagerProcedureType.DebtRestructuring
-                    && assemblyType == AssemblyType.Creditor)
+                    && assemblyType == AssemblyType.Creditors)
                 {
                     Собрание participantMeeting = new Собрание
                     {
@@ -625,7 +627,7 @@ namespace App.Payments
                         Повторное_собрание = adapter.IsRepeatedMeeting,
                         Отображается_в_таблице_4_2 = showInTable
                     };
-                    if (assemblyType == AssemblyType.Worker)
+                    if (assemblyType == AssemblyType.Workers)
                     {
                         meeting.Номер_газеты = adapter.номерГазеты == null
                             ? string.Empty
@@ -653,7 +655,7 @@ namespace App.Payments
         {
             int count = 0;
             AssemblyType assemblyType =
-                DeptorBO.IsBuilder(buffer.DebtorRow) ? AssemblyType.CreditorMeetingByInitiative : AssemblyType.Creditor;
+                DeptorBO.IsBuilder(buffer.DebtorRow) ? AssemblyType.BuilderCreditors : AssemblyType.Creditors;
 
 
             IEnumerable<AssemblyDS.AssemblyRow> assemblies =
@@ -691,8 +693,8 @@ namespace App.Payments
             AssemblyAdapter adapter = new AssemblyAdapter(found);
             // Committee and worker assemblies always yield zero, even if they are the assembly
             // found.
-            if (adapter.Type != AssemblyType.CreditorCommittee
-                && adapter.Type != AssemblyType.Worker)
+            if (adapter.Type != AssemblyType.Committee
+                && adapter.Type != AssemblyType.Workers)
             {
                 count = adapter
                     .AssemblyParticipantList
@@ -709,7 +711,7 @@ namespace App.Payments
         public static decimal GetTotalClaimSum(ManagerReportPreviewDataBuffer buffer)
         {
             AssemblyType assemblyType =
-                DeptorBO.IsBuilder(buffer.DebtorRow) ? AssemblyType.CreditorMeetingByInitiative : AssemblyType.Creditor;
+                DeptorBO.IsBuilder(buffer.DebtorRow) ? AssemblyType.BuilderCreditors : AssemblyType.Creditors;
 
 
             IEnumerable<AssemblyDS.AssemblyRow> assemblies =
