@@ -5,9 +5,9 @@ namespace GARTARO.ReportPreviewPersonal.Report.Helpers
     /// <summary>
     /// Converts between nullable dates and the day.month.year strings used in report models.
     /// </summary>
-    public class XMLModelDateHelper
+    public static class XMLModelDateHelper
     {
-        public static string GetDateString(DateTime? date)
+        public static string GetDateString(this DateTime? date)
         {
             // For example 5 March 2024 gives "05.03.2024"; the year is not padded.
             return date.HasValue
