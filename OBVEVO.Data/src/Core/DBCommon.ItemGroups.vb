@@ -147,6 +147,34 @@ Partial Module DBCommon
         AdditionalDocumentation = 67
         <CodeAndDescription("AdditionalMaterials", "Дополнительные материалы")>
         AdditionalMaterials = 68
+        ''' <summary>
+        ''' The groups the report of a citizen's estate (117 AssetReportBuilder) leaves out of the estate's
+        ''' groups (the citizen's own property root) and reports without units (movement expenses); no
+        ''' system row stands for them in the schema.
+        ''' </summary>
+        <CodeAndDescription("PERSONAL", "Имущество гражданина")>
+        PERSONAL = 69
+        <CodeAndDescription("MOVEMENT_EXPENSES", "Расходы на перемещение")>
+        MOVEMENT_EXPENSES = 70
+        ''' <summary>
+        ''' The subgroups of a citizen's movable and real property whose excluded items 117's
+        ''' ExcludedItemsReportBuilder describes with year and quantity, or with the real-estate data;
+        ''' no system row stands for them in the schema.
+        ''' </summary>
+        Вода_надводная = 71
+        Вода_подводная = 72
+        Самоходные_машины_и_прицепы_к_ним_Прочее = 73
+        Спецтехника = 74
+        Транспорт_легковой = 75
+        Транспорт_спец = 76
+        Транспорт_грузовой = 77
+        Здание_сооружение = 78
+        Земельный_участок = 79
+        Жилое = 80
+        Помещение = 81
+        ''' <summary>The property complex the citizen's property report files as real estate (117 PersonalPropertyData); no system row stands for it in the schema.</summary>
+        <CodeAndDescription("PropertyComplex", "Имущественный комплекс")>
+        PropertyComplex = 82
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
