@@ -4,6 +4,7 @@ using System.Data;
 using System.Text;
 using System.Web.Script.Serialization;
 using GARTARO.Data.CS.DebitorDebt.Model;
+using GARTARO.Domain.DebtorDebt;
 using log4net;
 using OBVEVO.Data;
 
