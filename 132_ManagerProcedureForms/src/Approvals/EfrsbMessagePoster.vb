@@ -57,7 +57,7 @@ Public Class EfrsbMessagePoster
     End Property
 
     Private creditorRegistryDS As OBVEVO.Data.CreditorRegistryDS
-    Public Property BridgeCreditorRegistryDS As OBVEVO.Data.CreditorRegistryDS Implements IEfrsbPostMessage.BridgeCreditorRegistryDS
+    Public Property BridgeCreditorRegistryDS As OBVEVO.Data.CreditorRegistryDS
         Get
             Return creditorRegistryDS
         End Get
@@ -66,7 +66,7 @@ Public Class EfrsbMessagePoster
         End Set
     End Property
     Private manProcIdValue As Guid
-    Public Property ManProcId As Guid Implements IEfrsbPostMessage.ManProcId
+    Public Property ManProcId As Guid
         Get
             ' Guid.Empty means unset: the value falls back to the controller's current procedure
             ' and keeps it. Setting Guid.Empty again makes the next read fall back once more.
@@ -82,7 +82,7 @@ Public Class EfrsbMessagePoster
     End Property
     Private fedresursMessageSetting As GARTARO.Data.CS.FedresursMessages.FormFedresursMessagePrepare.FormFedresursMessagePrepareSetting
 
-    Public Property FormDataAboutMessageEfrsbSetting As GARTARO.Data.CS.FedresursMessages.FormFedresursMessagePrepare.FormFedresursMessagePrepareSetting Implements IEfrsbPostMessage.FormDataAboutMessageEfrsbSetting
+    Public Property FormDataAboutMessageEfrsbSetting As GARTARO.Data.CS.FedresursMessages.FormFedresursMessagePrepare.FormFedresursMessagePrepareSetting
         Get
             Return fedresursMessageSetting
         End Get

@@ -12,12 +12,12 @@ Namespace BackgroundTasks
 
         Private Const TimeoutInMilliseconds As Integer = 8000
 
-        Public Function GetForm(Of T As System.Windows.Forms.Form)() As T Implements GARTARO.Data.CS.BackgroundTasks.IBackgroundProcessManagerBridge.GetForm
+        Public Function GetForm(Of T As System.Windows.Forms.Form)() As T
             ' Returns the first open form of type T, or Nothing when none is open.
             Return Application.OpenForms.OfType(Of T)().FirstOrDefault()
         End Function
 
-        Public Async Function DelayAsync() As Task Implements GARTARO.Data.CS.BackgroundTasks.IBackgroundProcessManagerBridge.AwaitReadyToUpdateUI
+        Public Async Function DelayAsync() As Task
             ' Other connection types return at once; only "MA" waits TimeoutInMilliseconds, 8
             ' seconds.
             If Not GARTARO.DBHelpers.DbConnectionUtils.GetConnectionTypeByConfig() = "MA" Then Return

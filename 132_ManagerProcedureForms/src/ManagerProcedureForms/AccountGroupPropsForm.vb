@@ -40,7 +40,7 @@ Public Class AccountGroupPropsForm
         Me.WebBrowser1.ObjectForScripting = Me
         Me.WebBrowser1.Navigate(OBVEVO.WebForms.Helpers.PathHelper.AccountPropsIndex)
     End Sub
-    Public Property AccountGroupInfo As AccountGroupInfo Implements IAccountGroupProps.AccountGroupInfo
+    Public Property AccountGroupInfo As AccountGroupInfo
 
     Public Sub OkForm(accountGroupInfoJson As String) Implements IAccountGroupProps.OkForm
         Me.AccountGroupInfo = JsonConvert.DeserializeObject(Of AccountGroupInfo)(accountGroupInfoJson)

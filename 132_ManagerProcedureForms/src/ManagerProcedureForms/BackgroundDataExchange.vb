@@ -181,11 +181,11 @@ Namespace ManagerProcedureForms
             End If
         End Sub
 
-        Public Event DataExchangeStarted As Action Implements IAutoDataTransfer.DataExchangeStarted
+        Public Event DataExchangeStarted As Action
 
         Public Event DataExchangeFinished As Action Implements IAutoDataTransfer.DataExchangeFinished
 
-        Public ReadOnly Property IsDataExchangeProcessing As Boolean Implements IAutoDataTransfer.IsDataExchangeProcessing
+        Public ReadOnly Property IsDataExchangeProcessing As Boolean
             Get
                 Return exchangeProcess IsNot Nothing
             End Get

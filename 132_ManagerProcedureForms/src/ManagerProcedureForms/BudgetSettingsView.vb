@@ -68,7 +68,7 @@ Public Class BudgetSettingsView
 
 #Region " DataAccess Methods "
 
-    Public Sub LoadSettings() Implements IView.LoadData
+    Public Sub LoadSettings()
         BudgetSettingsList.StartLoading()
 
         Me.BudgetSettingsData = BudgetSettingsBO.GetSettings(ItemTypeId, BudgetId, AccountCategory, False)

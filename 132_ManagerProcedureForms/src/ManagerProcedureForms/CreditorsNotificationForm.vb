@@ -64,7 +64,7 @@ Partial Public Class CreditorsNotificationForm
 
 #Region "extendeds  properties"
 
-    Public Property ImageDictionary As Dictionary(Of String, ImageWithSizeInfo) Implements IPdfForm.ImageDictionary
+    Public Property ImageDictionary As Dictionary(Of String, ImageWithSizeInfo)
         Get
             ' Loaded lazily once. With no stored signature the dictionary stays empty, and the
             ' manager is read again on every access.

@@ -184,7 +184,7 @@ Partial Public Class ManagerProcedureForm
         End Get
     End Property
 
-    Public ReadOnly Property GetCurrentRatio As Double Implements IManagerProcedureForm.GetCurrentRatio
+    Public ReadOnly Property GetCurrentRatio As Double
         Get
             Return _dpiScale
         End Get

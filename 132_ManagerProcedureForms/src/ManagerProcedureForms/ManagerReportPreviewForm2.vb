@@ -1186,7 +1186,7 @@ Public Class ManagerReportPreviewForm2
     ''' .doc, convert it to a PDF beside it, copy the PDF into the target folder, watermark the
     ''' copy, then open it and log.
     ''' </summary>
-    Public Sub ExportReportToPdf(args As BwFormArgs) Implements IGenerateReportInPDFExternal.GenerateReportInPDF
+    Public Sub ExportReportToPdf(args As BwFormArgs)
         FormProgress(Me, "Отчет арбитражного управляющего", "Подготовка документа")
 
         Try

@@ -124,7 +124,7 @@ Public Class PacketRequestBridge
     ''' dictionary stays empty and the database is queried again on every read. Assigning a
     ''' non-empty dictionary through the setter prevents the load.
     ''' </summary>
-    Public Property ImageDictionary As Dictionary(Of String, ImageWithSizeInfo) Implements IPacketRequestBridge.ImageDictionary
+    Public Property ImageDictionary As Dictionary(Of String, ImageWithSizeInfo)
         Get
             If _imageWithSizeCollection.Count = 0 Then
                 Dim managerRow = ManagerBO.GetById(_managerId).Manager.FirstOrDefault

@@ -46,7 +46,7 @@ Public Class PersonFinancialAnalysisForm
     ''' Page script calls this. Results are stored before the statistic is sent, so a storage
     ''' failure sends nothing.
     ''' </summary>
-    Public Sub SaveAndSendResults(resultsFinanaliz As Результаты) Implements IExternalPersonParamsFinanaliz.CatchOnFazeExecuteFinanalizExternal
+    Public Sub SaveAndSendResults(resultsFinanaliz As Результаты)
         Global.GARTARO.Data.CS.FA.BO.Storage.StoreForManProcId(DB.g_Connection, m_ManProcId, resultsFinanaliz)
         Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, m_ManProcId, Datamart.DMStatisticSections.Финансовый_анализ_Заполнение_отчета, Nothing)
     End Sub

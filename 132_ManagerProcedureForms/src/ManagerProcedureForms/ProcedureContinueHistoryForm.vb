@@ -16,13 +16,13 @@ Public Class ProcedureContinueHistoryForm
     Private Shared ReadOnly log As log4net.ILog = log4net.LogManager.GetLogger(GetType(ProcedureContinueHistoryForm))
     Private Const pageMainForm As String = "procedureContinueHistoryPerson.index.html?page=mainForm"
 
-    Public ReadOnly Property ProcedureContinueDatesJson As String Implements IManagerProcedureContinueHistory.ProcedureContinueDatesJson
+    Public ReadOnly Property ProcedureContinueDatesJson As String
         Get
             Return JsonConvert.SerializeObject(ProcedureContinueDates)
         End Get
     End Property
 
-    Public ReadOnly Property ProcedureContinueDate As Date? Implements IManagerProcedureContinueHistory.ProcedureContinueDate
+    Public ReadOnly Property ProcedureContinueDate As Date?
         Get
             Return _procedureContinueDate
         End Get

@@ -282,7 +282,7 @@ Namespace ManagerProcedureForms
         End Function
 
         'Получение пути до судебного акта
-        Public Function BrowsePdfFile() As String Implements IExternalCreateProcedure.OpenPdfDialog
+        Public Function BrowsePdfFile() As String
             Dim dialogCourtDoc As New OpenFileDialog
             dialogCourtDoc.Filter = "pdf files (*.pdf)|*.pdf"
             dialogCourtDoc.FilterIndex = 1

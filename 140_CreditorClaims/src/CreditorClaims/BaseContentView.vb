@@ -136,7 +136,7 @@ Public MustInherit Class BaseContentView
         Me.Panel2.Visible = Not hideContent
     End Sub
 
-    Public Overridable Sub ShowProcedureAlert(ByVal visible As Boolean) Implements IView.ShowDocumentAlert
+    Public Overridable Sub ShowProcedureAlert(ByVal visible As Boolean)
         ' Showing the alert hides the toolbar and the content panel, and hiding it shows them
         ' again; the label then fills the area.
         SetContentVisible(visible)

@@ -69,7 +69,7 @@ Public Class BudgetForm
         End Set
     End Property
 
-    Public ReadOnly Property Grid() As BaseXceedListControl Implements IView.Grid
+    Public ReadOnly Property Grid() As BaseXceedListControl
         Get
             Return BudgetGrid
         End Get

@@ -77,7 +77,7 @@ Namespace CreditorClaims
 			Return jsSerializer.Serialize(courtDocs)
 		End Function
 
-		Public Function GetCourtCreditorClaims() As String Implements IExternalCourtDocuments.GetCourtCreditorClaims
+		Public Function GetCourtCreditorClaims() As String
 			Dim courtCredClaims As List(Of CourtCreditorClaim) = OBVEVO.Data.BO.CaseBookCreditorClaimBO.GetClaimsByManProcId(_manProcId)
 
 			Dim jsSerializer = New JavaScriptSerializer()

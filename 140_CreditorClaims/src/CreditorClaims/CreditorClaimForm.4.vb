@@ -209,20 +209,20 @@ Partial Public Class CreditorClaimForm
     ''' Требование.
     ''' </summary>
     Public ReadOnly Property GetClaimRow As CreditorClaimRow _
-           Implements IExternalCreditor.GetClaimRow
+
         Get
             Return _creditorRegistryData.CreditorClaim.FirstOrDefault()
         End Get
     End Property
 
     Public Property SelectTabOnLoadForm() As String _
-        Implements IExternalCreditor.SelectTabOnLoadForm
+
 
     ''' <summary>
     ''' Все датасеты формы
     ''' </summary>
     Public ReadOnly Property GetRegistryDS As CreditorRegistryDS _
-        Implements IExternalCreditor.GetRegistryDS
+
         Get
             Return _creditorRegistryData
         End Get
@@ -232,7 +232,7 @@ Partial Public Class CreditorClaimForm
     ''' Датасет счета
     ''' </summary>
     Public ReadOnly Property GetAccountDS As AccountDS _
-       Implements IExternalCreditor.GetAccountDS
+
         Get
             Return _accountDataSet
         End Get
@@ -242,7 +242,7 @@ Partial Public Class CreditorClaimForm
     ''' Имя вкладки журнала изменений
     ''' </summary>
     Public ReadOnly Property GetHistTabName As String _
-           Implements IExternalCreditor.GetHistTabName
+
         Get
             ' Empty when the history tab control is absent.
             If tbpHistory IsNot Nothing Then

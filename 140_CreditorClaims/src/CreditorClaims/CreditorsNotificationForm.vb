@@ -242,7 +242,7 @@ Partial Public Class CreditorsNotificationForm
     End Function
 
     'Получаем Dictionary для присоединения изображений
-    Public Property ImageDictionary() As Dictionary(Of String, ImageWithSizeInfo) Implements IExternalPacketCreditorsNotification.ImageDictionary
+    Public Property ImageDictionary() As Dictionary(Of String, ImageWithSizeInfo)
         Get
             ' The signature is loaded only while the dictionary is empty. A manager with no
             ' signature leaves it empty, so the database is read again on each get.

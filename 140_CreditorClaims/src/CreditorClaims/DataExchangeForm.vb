@@ -453,7 +453,7 @@ Public Class DataExchangeForm
 #End Region
 
 #Region "GalteNor"
-	Public Function GalteNorAccountRegister(ByVal js As String) As String Implements IExternalDataExchange.GalteNorAccountRegister
+	Public Function GalteNorAccountRegister(ByVal js As String) As String
 		Dim registerInfo As GaltenorAccountRegisterInfo = JsonConvert.DeserializeObject(Of GaltenorAccountRegisterInfo)(js)
 		Dim result As New RegisterResult()
 		result.IsSuccessful = False
@@ -569,7 +569,7 @@ Public Class DataExchangeForm
 		_bgWorker.ReportProgress(0, String.Format("Проверка состояния регистрации учётной записи в системе Bankro.TECH: ""{0}""", If(e.IsRegistered, "Зарегистрирована", "Не зарегистрирована")))
 	End Sub
 
-	Public Function GetGaltenorAccountInfo() As String Implements IExternalDataExchange.GetGaltenorAccountInfo
+	Public Function GetGaltenorAccountInfo() As String
 		Dim manprocRow As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
 		Dim managerId As Integer = manprocRow.ManagerProcedure(0).manager_id
 		Dim managerInfo As ManagerDS = ManagerBO.GetById(managerId)
@@ -621,7 +621,7 @@ Public Class DataExchangeForm
 		Return New JavaScriptSerializer().Serialize(New App.Payments.ContactInfo(Of String, String, String, String)(firstname, lastname, email, phone))
 	End Function
 
-	Public Sub SaveGaltenorAccountInfo(ByVal js As String) Implements IExternalDataExchange.SaveGaltenorAccountInfo
+	Public Sub SaveGaltenorAccountInfo(ByVal js As String)
 		Dim galtenorAccountInfo As GaltenorAccountInfo = JsonConvert.DeserializeObject(Of GaltenorAccountInfo)(js)
 		Dim manprocRow As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
 		Dim managerId As Integer = manprocRow.ManagerProcedure(0).manager_id

@@ -25,7 +25,7 @@ Partial Public Class DebtorForm
 
 #Region "Properties"
 
-    Public ReadOnly Property ManProcId() As System.Guid Implements IExternalDebtor.ManProcId
+    Public ReadOnly Property ManProcId() As System.Guid
         Get
             ' Returns the manager procedure id that the constructor computed or received.
             Return _debtorId2

@@ -610,7 +610,7 @@ Namespace CreditorClaims
             Me.txtFormulationExample.Text = formulation
         End Sub
 
-        Public Property CloseEnabled As Boolean Implements IExternalDebtor.CloseEnabled
+        Public Property CloseEnabled As Boolean
             Get
                 Return _flagSixth
             End Get

@@ -97,7 +97,7 @@ Partial Public Class DebtorForm
     ''' one. Any failure while reading, parsing or indexing is rethrown as BOException with the
     ''' original as the inner exception.
     ''' </summary>
-    Public Function GetPhysicIncome(ueInfoText As Integer) As PhysicIncomes Implements IExternalDebtor.GetPhysicIncomeById
+    Public Function GetPhysicIncome(ueInfoText As Integer) As PhysicIncomes
         Try
             Dim dbModel = Json.JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(_debtorDataSet.Deptor(0).json)
 

@@ -39,7 +39,7 @@ Public Class DepositBridge
 
     End Function
 
-    Public Function UpdateReceivedInList(linqList As String, dsProcedure As ManagerProcedureDS, troller As IWin32Window) As String Implements IDepositBridge.UpdateReceivedInList
+    Public Function UpdateReceivedInList(linqList As String, dsProcedure As ManagerProcedureDS, troller As IWin32Window) As String
 
         ' Statistics are sent before the confirmation prompt, so the call is counted even when the
         ' user declines.

@@ -125,7 +125,7 @@ Namespace CreditorClaims
         ''' Returns infant_sum as the text received, with no separator conversion. Returns an empty
         ''' string on no data or on error.
         ''' </summary>
-        Public Function GetInfantSum(ByVal addressText As String) As String Implements GARTARO.Data.CS.LivingWage.Model.ILivingWageBridge.GetInfantSumm
+        Public Function GetInfantSum(ByVal addressText As String) As String
 
             Dim InfantSumm = String.Empty
 
@@ -222,7 +222,7 @@ Namespace CreditorClaims
         ''' Picks region2 (actual region) or region1 by the use_fact_region_for_living_wage flag. A
         ''' null field leaves the address empty.
         ''' </summary>
-        Public Function CalculateLivingWage(ByVal DSDeptor As OBVEVO.Data.DeptorDS.DeptorRow) As String Implements GARTARO.Data.CS.LivingWage.Model.ILivingWageBridge.GetSumLivingWage
+        Public Function CalculateLivingWage(ByVal DSDeptor As OBVEVO.Data.DeptorDS.DeptorRow) As String
 
             Dim total = 0.0
             Dim Dependentnum = 0
@@ -308,7 +308,7 @@ Namespace CreditorClaims
         ''' Both counts are reset to zero first. With empty or unreadable json they stay zero, and
         ''' the error is only logged.
         ''' </summary>
-        Public Sub CountDependents(ByVal json As String, ByRef infantCount As Integer, ByRef disabledInfantCount As Integer) Implements GARTARO.Data.CS.LivingWage.Model.ILivingWageBridge.GetCountDependent
+        Public Sub CountDependents(ByVal json As String, ByRef infantCount As Integer, ByRef disabledInfantCount As Integer)
             infantCount = 0
             disabledInfantCount = 0
 

@@ -225,7 +225,7 @@ Public Class ManagerListForm
 
 #Region "RefreshListControl"
 
-    Public Sub RefreshManagers() Implements IView.RefreshListControl
+    Public Sub RefreshManagers()
         Me.LoadManagers()
         ' After a reload, the previously selected manager is selected again. Guid.Empty means
         ' nothing was selected.

@@ -74,7 +74,7 @@ Namespace CreditorClaims
         End Property
 #End Region
 
-        Public ReadOnly Property GetCurrentRatio As Double Implements IManagerProcedureForm.GetCurrentRatio
+        Public ReadOnly Property GetCurrentRatio As Double
             Get
                 Return _currentRatio
             End Get

@@ -191,7 +191,7 @@ Partial Public Class ManagerReportPreviewForm
         Return String.Empty
     End Function
 
-    Public Function GetFoldersForApprovedReportDocs() As String Implements IManagerReportPreviewExternal.GetFoldersForApprovedReportDocs
+    Public Function GetFoldersForApprovedReportDocs() As String
         Dim reportDocsPath = AttachedFileHelper.GetCurrentFilesPath(_manProcId, True)
 
         If Not Directory.Exists(reportDocsPath) Then
@@ -252,7 +252,7 @@ Partial Public Class ManagerReportPreviewForm
         form.ShowDialog(Me)
     End Sub
 
-    Public Sub UpdateReportStatus(data As String) Implements IManagerReportPreviewExternal.UpdateReportStatus
+    Public Sub UpdateReportStatus(data As String)
         Dim massReport As Report = JsonConvert.DeserializeObject(Of Report)(data)
         ' The approval date is always set to the local current time, whatever the page sent.
         massReport.ApproveDate = Date.Now
@@ -287,7 +287,7 @@ Partial Public Class ManagerReportPreviewForm
     ''' <summary>
     '''   Получить полный путь к файлу отчета.
     ''' </summary>
-    Public Function GetReportFullPath(manProcIdText As String, fileName As String) As String Implements IManagerReportPreviewExternal.GetReportFullPath
+    Public Function GetReportFullPath(manProcIdText As String, fileName As String) As String
         Dim manprocId As Guid
         ' An unparsable id throws, and the page sees the call fail.
         If Not Guid.TryParse(manProcIdText, manprocId) Then
@@ -1363,7 +1363,7 @@ Partial Public Class ManagerReportPreviewForm
         Return callbackId
     End Function
 
-    Public Function PrintApprovedReport(template As String, withSign As Boolean, isApproved As Boolean, Optional signFileName As String = Nothing) As String Implements IManagerReportPreviewExternal.PrintApprovedReport
+    Public Function PrintApprovedReport(template As String, withSign As Boolean, isApproved As Boolean, Optional signFileName As String = Nothing) As String
         _printApproved = isApproved
         scanfilename = signFileName
         _withSign = withSign
@@ -1397,7 +1397,7 @@ Partial Public Class ManagerReportPreviewForm
         Return callbackId
     End Function
 
-    Public Function PrintApprovedReportInPDF(template As String, withSign As Boolean, saveFolder As String, openFolder As Boolean, Optional signFileName As String = Nothing) As String Implements IGenerateReportInPDFExternal.PrintApprovedReportInPDF
+    Public Function PrintApprovedReportInPDF(template As String, withSign As Boolean, saveFolder As String, openFolder As Boolean, Optional signFileName As String = Nothing) As String
         scanfilename = signFileName
         _withSign = withSign
         openFolderAfterSaving = openFolder

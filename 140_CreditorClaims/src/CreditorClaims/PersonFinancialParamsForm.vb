@@ -83,7 +83,7 @@ Public Class PersonFinancialParamsForm
     ''' The page calls this through the interface member GetResults. The results are stored for this
     ''' procedure before the statistic is sent.
     ''' </summary>
-    Public Sub SaveResults(finanalizResults As Результаты) Implements IExternalPersonParamsFinanaliz.GetResults
+    Public Sub SaveResults(finanalizResults As Результаты)
         Storage.StoreForManProcId(DB.g_Connection, mManProcId, finanalizResults)
         DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, mManProcId, DMStatisticSections.FinanalizGenerated, Nothing)
     End Sub

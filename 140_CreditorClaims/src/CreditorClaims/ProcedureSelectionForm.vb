@@ -321,7 +321,7 @@ Namespace CreditorClaims
 #End Region
 #Region "Galtenor"
         ''' <summary> Старую процедуру загрузки процедур с сайта суда можно использовать в новой форме </summary>
-        Public Function LoadFromGaltenorToStoreAsync() As String Implements IExternalSelectNewProcedure.LoadFromGaltenorToStoreAsync
+        Public Function LoadFromGaltenorToStoreAsync() As String
             Dim callbackId = Guid.NewGuid()
             If _galtenorLoadingThread Is Nothing Then
                 ThreadPool.QueueUserWorkItem(AddressOf DoLoadGaltenorCallback, New BwArgs(callbackId, Nothing))
@@ -398,7 +398,7 @@ Namespace CreditorClaims
         End Sub
 
         ''' <summary> Отмена процесса загрузки процедур с сайта суда </summary>
-        Public Sub CancelGaltenorLoad() Implements IExternalSelectNewProcedure.CancelGaltenorLoad
+        Public Sub CancelGaltenorLoad()
             Try
                 If _galtenorLoadingThread IsNot Nothing Then
                     _galtenorLoadingThread.Abort()

@@ -82,7 +82,7 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Without an id, a new contact of type Creditor is created.
         ''' </summary>
-        Public Function EdiReceiver(Optional receiverContactId As Guid? = Nothing) As PaymentReceiver Implements IReceivingPaymentsBridge.EditPaymentReceiver
+        Public Function EdiReceiver(Optional receiverContactId As Guid? = Nothing) As PaymentReceiver Implements IReceivingPaymentsBridge.EdiReceiver
             Dim receiverForm = If(receiverContactId.HasValue, New ContactEditForm(receiverContactId.Value),
                                                               New ContactEditForm(Creditor))
             If receiverForm.ShowDialog(_ownerWindow) = DialogResult.OK Then

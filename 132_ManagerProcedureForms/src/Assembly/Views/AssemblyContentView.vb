@@ -335,22 +335,22 @@ Namespace Assembly.Views
             Return result
         End Function
 
-        Sub SetDocumentsGenerationType(isPackage As Boolean) Implements IAssembly.SetDocumentsGenerationType, IExternalDocuments.SetDocumentsGenerationType
+        Sub SetDocumentsGenerationType(isPackage As Boolean) Implements IExternalDocuments.SetDocumentsGenerationType
             _log.Warn("AssemblyContentView - начали IAssembly.SetDocumentsGenerationType")
             AssemblyController.SetDocumentsGenerationType(isPackage)
         End Sub
 
-        Function GetDocumentsGenerationType() As Boolean Implements IAssembly.GetDocumentsGenerationType, IExternalDocuments.GetDocumentsGenerationType
+        Function GetDocumentsGenerationType() As Boolean Implements IExternalDocuments.GetDocumentsGenerationType
             _log.Warn("AssemblyContentView - начали IAssembly.GetDocumentsGenerationType")
             Return AssemblyController.GetDocumentsGenerationType()
         End Function
 
-        Sub GenerateNotify(json As String) Implements IAssembly.GenerateNotify, IExternalDocuments.GenerateNotify
+        Sub GenerateNotify(json As String) Implements IExternalDocuments.GenerateNotify
             _log.Warn("AssemblyContentView - начали IAssembly.GenerateNotify")
             AssemblyController.SendAssemblyDocument(json, False)
         End Sub
 
-        Sub GenerateNotifyPackage(json As String, isPackage As Boolean) Implements IAssembly.GenerateNotifyPackage, IExternalDocuments.GenerateNotifyPackage
+        Sub GenerateNotifyPackage(json As String, isPackage As Boolean) Implements IExternalDocuments.GenerateNotifyPackage
             _log.Warn("AssemblyContentView - начали IAssembly.GenerateNotifyPackage")
             AssemblyController.SendAssemblyDocument(json, isPackage)
         End Sub
@@ -371,7 +371,7 @@ Namespace Assembly.Views
             Alert.Info(Nothing, $"Для {section} формирование Уведомления о собрании в формате PDF находится в процессе разработки")
         End Sub
 
-        Sub PrintEnvelope(json As String) Implements IAssembly.PrintEnvelope, IExternalDocuments.PrintEnvelope
+        Sub PrintEnvelope(json As String) Implements IExternalDocuments.PrintEnvelope
             _log.Warn("AssemblyContentView - начали IAssembly.PrintEnvelope")
             AssemblyController.PrintEnvelopes(json)
         End Sub
@@ -632,7 +632,7 @@ Namespace Assembly.Views
             End If
         End Function
 
-        Sub GenerateTemplateById(json As String, Assembly As String) Implements IAssembly.GenerateTemplateById, IExternalDocuments.GenerateTemplateById
+        Sub GenerateTemplateById(json As String, Assembly As String) Implements IExternalDocuments.GenerateTemplateById
             _log.Warn("AssemblyContentView - начали IAssembly.GenerateTemplateById")
             AssemblyController.OpenAssemblyDocument(json, Assembly)
         End Sub
@@ -673,7 +673,7 @@ Namespace Assembly.Views
             Return AssemblyController.GetDefaultAddressesForAssembly(strJsonProcedureList, isFromIndividual)
         End Function
 
-        Sub GenerateBulletinPackage(json As String, isPackage As Boolean) Implements IAssembly.GenerateBulletinPackage, IExternalDocuments.GenerateBulletinPackage
+        Sub GenerateBulletinPackage(json As String, isPackage As Boolean) Implements IExternalDocuments.GenerateBulletinPackage
             _log.Warn("AssemblyContentView - начали IAssembly.GenerateBulletinPackage")
             AssemblyController.PrintBallotPackage(json, isPackage)
         End Sub
@@ -688,7 +688,7 @@ Namespace Assembly.Views
             Return AssemblyController.GetFullAgenda()
         End Function
 
-        Sub GenerateVoteList() Implements IAssembly.GenerateVoteList, IExternalDocuments.GenerateVoteList
+        Sub GenerateVoteList() Implements IExternalDocuments.GenerateVoteList
             _log.Warn("AssemblyContentView - начали IAssembly.GenerateVoteList")
             AssemblyController.ShowDocumentsBrowser()
         End Sub

@@ -186,7 +186,7 @@ Namespace App.Hashing
             Log.WarnFormat("JS: {0}", value)
         End Sub
 
-        Public Overrides Function GetViewName() As String Implements IAssembly.GetViewName
+        Public Overrides Function GetViewName() As String
             Return "SAssembly"
         End Function
 
@@ -207,7 +207,7 @@ Namespace App.Hashing
             End If
         End Sub
 
-        Public Overrides Function GetViewContent() As String Implements IAssembly.GetViewContent
+        Public Overrides Function GetViewContent() As String
             Log.WarnFormat("BaseBrowserContentView - начали IAssembly.GetViewContent")
             Return AssemblyController.GetJsonAssemblyCurrent()
         End Function
