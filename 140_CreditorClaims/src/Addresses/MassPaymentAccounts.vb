@@ -147,7 +147,7 @@ Public Class MassPaymentAccounts
     ''' </summary>
     Public Shared Function ShowDebtorAccountDialog(managerProcedureId As Guid, debtorId As Guid, isMain As Boolean) As String
         Dim deptorAccounts = OBVEVO.Data.BO.DeptorAccountBO.GetByDeptorId(debtorId)
-        Dim bridge As New CreditorClaims.DebtorAccountBridge
+        Dim bridge As New ManagerProcedureForms.DebtorAccountBridge
         Dim str = String.Empty
 
         Using deptorAccountForm As New FormDebtorAccount(CreditorClaims.LicenseManager2.CurrentLicense.license_id, CreditorClaims.WorkspaceState.MaxSupportDate, bridge, deptorAccounts, managerProcedureId, debtorId, CreditorClaims.WorkspaceState.CurrentUser.Id, False, False, False)
