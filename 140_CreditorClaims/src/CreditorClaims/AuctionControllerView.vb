@@ -101,7 +101,7 @@ Public Class AuctionContentView
         Return ""
     End Function
 
-    Public Function AskAboutNewAuction() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Auction.IAuctionExternal.AskAboutNewAuction
+    Public Function AskAboutNewAuction() As Boolean? Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Auction.IAuctionExternal.AskAboutNewAuction
 
         ' A new auction is created only when the notice returns True, and the same answer goes
         ' back to the caller.
@@ -110,6 +110,10 @@ Public Class AuctionContentView
             CType(AMABaseController.Instance, MainController).DoCreateNewAuction()
         End If
         Return resultAsk
+    End Function
+
+    Public Function GetBiddingOldDisable() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Auction.IAuctionExternal.GetBiddingOldDisable
+        Return GARTARO.Settings.CommonSettings.AMASettings.BiddingOldDisable
     End Function
 
 #Region "BiddingJS"
