@@ -208,9 +208,9 @@ Public Class CalendarActionHandler
             ' RDG, RIG and ZPPSDFL get the mass report preview. All other procedure types get the
             ' single report preview.
             If (man_proc_type = DBCommon.ManagerProcedureType.DebtRestructuring) OrElse (man_proc_type = DBCommon.ManagerProcedureType.PropertyRealization) OrElse (man_proc_type = DBCommon.ManagerProcedureType.DeceasedDebtor) Then
-                ReportPreviewLauncher.PreviewMassReport(cal_group_title.ManProcId, cal_group_title.ProcedureID, cal_group_title.MainForm, False)
+                ReportLauncher.ShowMassReportDialog(cal_group_title.ManProcId, cal_group_title.ProcedureID, cal_group_title.MainForm, False)
             Else
-                ReportPreviewLauncher.PreviewReport(cal_group_title.ManProcId, cal_group_title.ProcedureID, cal_group_title.MainForm)
+                ReportLauncher.ShowSectionDialog(cal_group_title.ManProcId, cal_group_title.ProcedureID, cal_group_title.MainForm)
             End If
             Return True
         Else
