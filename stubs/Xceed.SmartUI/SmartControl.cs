@@ -147,19 +147,25 @@ namespace Xceed.SmartUI
         {
             base.OnMouseMove(e);
             SmartItem item = ItemAt(e.Location);
-            if (item == hover) return;
-            if (hover != null) hover.mouseOver = false;
-            hover = item;
-            if (item != null) item.mouseOver = true;
-            Cursor = item?.Cursor ?? Cursors.Default;
-            toolTip.SetToolTip(this, item?.ToolTipText);
-            Invalidate();
+            if (item != hover)
+            {
+                if (hover != null) { hover.mouseOver = false; hover.OnMouseLeave(EventArgs.Empty); }
+                hover = item;
+                if (item != null) { item.mouseOver = true; item.OnMouseEnter(EventArgs.Empty); }
+                Cursor = item?.Cursor ?? Cursors.Default;
+                toolTip.SetToolTip(this, item?.ToolTipText);
+                Invalidate();
+            }
+            item?.OnMouseMove(ToItem(item, e));
         }
+
+        private static MouseEventArgs ToItem(SmartItem item, MouseEventArgs e) =>
+            new MouseEventArgs(e.Button, e.Clicks, e.X - item.Bounds.X, e.Y - item.Bounds.Y, e.Delta);
 
         protected override void OnMouseLeave(EventArgs e)
         {
             base.OnMouseLeave(e);
-            if (hover != null) hover.mouseOver = false;
+            if (hover != null) { hover.mouseOver = false; hover.OnMouseLeave(EventArgs.Empty); }
             hover = null;
             Invalidate();
         }
@@ -175,6 +181,8 @@ namespace Xceed.SmartUI
         protected override void OnMouseUp(MouseEventArgs e)
         {
             base.OnMouseUp(e);
+            SmartItem over = ItemAt(e.Location);
+            over?.OnMouseUp(ToItem(over, e));
             SmartItem item = pressed;
             pressed = null;
             if (item == null) return;

@@ -245,6 +245,15 @@ namespace Xceed.SmartUI
 
         public event SmartItemClickEventHandler Click;
 
+        /// <summary>Mouse events of the item, raised by its control; MouseMove/MouseUp positions are relative to the item.</summary>
+        public event EventHandler MouseEnter, MouseLeave;
+        public event MouseEventHandler MouseMove, MouseUp;
+
+        protected internal virtual void OnMouseEnter(EventArgs e) => MouseEnter?.Invoke(this, e);
+        protected internal virtual void OnMouseLeave(EventArgs e) => MouseLeave?.Invoke(this, e);
+        protected internal virtual void OnMouseMove(MouseEventArgs e) => MouseMove?.Invoke(this, e);
+        protected internal virtual void OnMouseUp(MouseEventArgs e) => MouseUp?.Invoke(this, e);
+
         /// <summary>Clicks the item from code, as a click of the mouse would.</summary>
         public void DoClick() => ItemClicked(ClickSource.Code);
 
