@@ -333,7 +333,7 @@ namespace Xceed.SmartUI.Controls.CheckedListBox
         internal override void ItemClicked(ClickSource source)
         {
             var list = ParentSmartControl as SmartCheckedListBox;
-            if (list != null) list.SelectedItem = this;
+            if (list != null && CanBeSelected) list.SelectedItem = this;
             if (source != ClickSource.MouseOrKeyboard || list == null || Cursor.Position.X - list.PointToScreen(Bounds.Location).X < 20) Checked = !Checked;
             base.ItemClicked(source);
         }

@@ -245,6 +245,9 @@ namespace Xceed.SmartUI
 
         public event SmartItemClickEventHandler Click;
 
+        /// <summary>Whether a click may make the item its control's selected item (items the program draws as plain commands say no).</summary>
+        public virtual bool CanBeSelected => Enabled && Visible;
+
         /// <summary>Mouse events of the item, raised by its control; MouseMove/MouseUp positions are relative to the item.</summary>
         public event EventHandler MouseEnter, MouseLeave;
         public event MouseEventHandler MouseMove, MouseUp;

@@ -125,16 +125,6 @@ Public Enum KeyChoice
     SupportKey
 End Enum
 
-Public Enum AddressKind
-    LegalAddress
-    HomeAddress
-    ReporterAddress
-    ''' <summary>
-    ''' The other members start at 0, so the default is set apart with -1.
-    ''' </summary>
-    DefaultAddress = -1
-End Enum
-
 ''' <summary>
 ''' Each value is the number of months covered; for example, TwoQuarter = 6.
 ''' </summary>
