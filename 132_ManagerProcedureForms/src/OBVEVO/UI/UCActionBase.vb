@@ -79,7 +79,7 @@ Public Class UIActionBase
 
     #Region "Конструктор"
 
-    Public Sub New(action As AMA.UIBase.Action, Optional separator As Boolean = False)
+    Public Sub New(action As OBVEVO.UIBase.Action, Optional separator As Boolean = False)
         Title = action.Title
         Command = action.Command
         IsSeparator = separator

@@ -196,12 +196,12 @@ Public Class PostMessageService
     Public Function GetInfoByEfrsbMessageNumber(Sum As String) As EfrsbMessageRowClientInfo Implements IEfrsbPostMessage.GetInfoByEfrsbMessageNumber
         ' Base_url is shared by every client, so it is set again from settings on each call. This
         ' also changes it for all other clients.
-        Interop.Elrolor.Clients.Client.Base_url = Global.OBVEVO.Common.Settings.Instance.BaseEfrsbUrl
+        Global.Interop.Elrolor.Clients.Client.Base_url = Global.OBVEVO.Common.Settings.Instance.BaseEfrsbUrl
 
-        Dim efrClient = New Interop.Elrolor.Clients.Client() With {
+        Dim efrClient = New Global.Interop.Elrolor.Clients.Client() With {
             .License_token = LicenseManager2.CurrentLicense.license_id
         }
-        Dim efMessageRow As Interop.Elrolor.Clients.MessageRow = Nothing
+        Dim efMessageRow As Global.Interop.Elrolor.Clients.MessageRow = Nothing
         ' A failed request is logged and not rethrown. efMessageRow stays Nothing, so the caller
         ' receives Nothing.
         Try
@@ -212,7 +212,7 @@ Public Class PostMessageService
             ' in the log.
             log.ErrorFormat(
                 "url - {0}/efrsb/ama-api.php/message?number={1}&auth=(Токен). Произошла ошибка при получении сообщения по номеру - {2}",
-                Interop.Elrolor.Clients.Client.Base_url,
+                Global.Interop.Elrolor.Clients.Client.Base_url,
                 Sum, ex)
         End Try
         Return ConvertMessageRow(efMessageRow)
@@ -221,7 +221,7 @@ Public Class PostMessageService
     ''' <summary>
     ''' A Nothing row gives Nothing. Otherwise the fields are copied one to one.
     ''' </summary>
-    Public Shared Function ConvertMessageRow(ueInfoText As Interop.Elrolor.Clients.MessageRow) As EfrsbMessageRowClientInfo
+    Public Shared Function ConvertMessageRow(ueInfoText As Global.Interop.Elrolor.Clients.MessageRow) As EfrsbMessageRowClientInfo
         If ueInfoText Is Nothing Then Return Nothing
         Dim info As New EfrsbMessageRowClientInfo() With {
                             .Revision = ueInfoText.Revision,
