@@ -414,6 +414,15 @@ Namespace BackgroundTasks
             Return JsonConvert.SerializeObject(New GARTARO.Domain.SchedullerSettings() With {.SyncAssembly = True, .SyncCourtDates = True, .SyncTrades = True})
         End Function
 
+        ''' <summary>Keeps the scheduler options in the user's row, where GetSchedullerOptions reads them.</summary>
+        Public Sub SaveSchedullerOptions(optionsString As String) Implements ISchedullerExternal.SaveSchedullerOptions
+            Dim userData As UserDS = BO.UserBO.GetById(WorkspaceState.CurrentUser.Id)
+            If userData.User.Count > 0 Then
+                userData.User(0).scheduller_options = optionsString
+                BO.UserBO.Update(userData)
+            End If
+        End Sub
+
         ''' <summary>
         ''' Получение списка мероприятий за месяц
         ''' </summary>

@@ -608,6 +608,15 @@ Namespace ManagerProcedureForms
                     })
         End Function
 
+        ''' <summary>Keeps the page's scheduler options in the user's row, where GetSchedullerOptions reads them.</summary>
+        Public Sub SaveSchedullerOptions(optionsString As String) Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.SaveSchedullerOptions
+            Dim dt = UserBO.GetById(WorkspaceState.CurrentUser.Id)
+            If dt.User.Count > 0 Then
+                dt.User(0).scheduller_options = optionsString
+                UserBO.Update(dt)
+            End If
+        End Sub
+
 #End Region
 
 #Region "Select folder dialog"
