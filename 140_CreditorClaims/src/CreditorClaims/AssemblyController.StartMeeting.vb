@@ -387,7 +387,7 @@ Namespace CreditorClaims
             ' from the assembly row.
             Dim demandModel = DataAboutMessageEfrsbController.GetDataFromRowOrNew(demandRow, CurrentAssemblyAdapter.GetAssemblyRow, False)
 
-            Dim postMessage = New App.Messaging.PostMessageService()
+            Dim postMessage = New Global.Approvals.EfrsbMessagePoster()
 
             Dim formEfrsbSetting = New FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting()
             ' Once MaxSupportDate has passed, the form opens without the find-by-message-number
@@ -489,7 +489,7 @@ Namespace CreditorClaims
             ' and its rows live in a separate cached dataset.
             Dim resultDemandModel = DataAboutMessageEfrsbController.GetDataFromRowOrNew(resultDemandRow, CurrentAssemblyAdapter.GetAssemblyRow, True)
 
-            Dim resultPostMessage = New App.Messaging.PostMessageService()
+            Dim resultPostMessage = New Global.Approvals.EfrsbMessagePoster()
 
             Dim formEfrsbSetting = New FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting()
             If WorkspaceState.MaxSupportDate < DateTime.Now Then

@@ -26,7 +26,7 @@ Partial Public Class CreditorClaimForm
     ''' </summary>
     Private Sub OpenEfrsbMessage(isInclusion As Boolean)
         Dim messageModel As DataAboutMessageEfrsbModel = DataAboutMessageEfrsbController.GetDataFromRowOrNew(GetDemandRow(isInclusion), GetRegistryDS, isInclusion)
-        Dim postMessage As New App.Messaging.PostMessageService() With {
+        Dim postMessage As New Global.Approvals.EfrsbMessagePoster() With {
             .BridgeCreditorRegistryDS = GetRegistryDS,
             .ManProcId = ProcedureRow.manproc_id
         }

@@ -515,7 +515,7 @@ Namespace CreditorClaims
             Dim existsRow As EfrsbDemandDS.EfrsbDemandRow = GetEfrsbDemandRow()
             Dim dtoDataEfrsbInput As DataAboutMessageEfrsbModel = DataAboutMessageEfrsbController.GetDataFromRowOrNew(existsRow, ManProc)
 
-            Dim fedresursPostMessage As New PostMessageService
+            Dim fedresursPostMessage As New Global.Approvals.EfrsbMessagePoster
 
             Dim formSetting As New FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting
 

@@ -35,14 +35,14 @@ Public Class CreditorClaimBridge
                 }
     End Sub
 
-    Private Shared Sub FillPostMessage(postMessage As PostMessageService, eEfrsbSetting As TabItemInfo)
+    Private Shared Sub FillPostMessage(postMessage As Global.Approvals.EfrsbMessagePoster, eEfrsbSetting As TabItemInfo)
         ' The claim is reloaded for every claim and overwrites the previous one on the shared post
         ' message service.
         postMessage.BridgeCreditorRegistryDS = CreditorClaimBO.GetById(GetConnection(), eEfrsbSetting.Claim.ClaimId)
         postMessage.ManProcId = eEfrsbSetting.ManagerProcedure.ManProcId
     End Sub
 
-    Private Shared Function SetEfrsb(postMessage As PostMessageService, trollerSetting As FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting, eEfrsbSetting As TabItemInfo, isCreditorClaimDemand As Boolean, ByRef cal_group_title As Boolean, Optional parent As IWin32Window = Nothing) As Boolean
+    Private Shared Function SetEfrsb(postMessage As Global.Approvals.EfrsbMessagePoster, trollerSetting As FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting, eEfrsbSetting As TabItemInfo, isCreditorClaimDemand As Boolean, ByRef cal_group_title As Boolean, Optional parent As IWin32Window = Nothing) As Boolean
 
         SetAdditionDataInfos(trollerSetting, eEfrsbSetting)
         FillPostMessage(postMessage, eEfrsbSetting)
@@ -188,7 +188,7 @@ Public Class CreditorClaimBridge
 
     Private Shared Function QueryForEfrsb(creditorClaimQuery As QueryInfo,
                                           tabItems As Dictionary(Of Guid, TabItemInfo),
-                                          dataMessage As PostMessageService,
+                                          dataMessage As Global.Approvals.EfrsbMessagePoster,
                                           trollerSetting As FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting,
                                           isCreditorClaimDemand As Boolean,
                                           ByRef cal_group_title As Boolean,
@@ -238,7 +238,7 @@ Public Class CreditorClaimBridge
 
         Dim tabItems = GetTabItems(creditorClaimQuery, isCreditorClaimDemand)
 
-        Dim postMessage = New PostMessageService
+        Dim postMessage = New Global.Approvals.EfrsbMessagePoster
         Dim trollerSetting = DataAboutMessageEfrsbController.GetFormSettings(Global.CreditorClaims.WorkspaceState.MaxSupportDate, Nothing)
         ' Next is offered only when there is more than one claim to walk.
         trollerSetting.ShowGoToTheNextMessageBtn = tabItems.Count > 1
