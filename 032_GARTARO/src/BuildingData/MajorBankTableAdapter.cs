@@ -31,9 +31,9 @@ namespace BuildingData
         /// Reads the whole MajorBank table into a new data set; pass the open transaction when
         /// called inside one, or the command may not run on that connection.
         /// </summary>
-        public GARTARO.Data.CS.MajorBank.Dataset.MajorBankDS Fetch(IDbTransaction transaction = null)
+        public OBVEVO.Data.MajorBankDS Fetch(IDbTransaction transaction = null)
         {
-            GARTARO.Data.CS.MajorBank.Dataset.MajorBankDS dataSet = new GARTARO.Data.CS.MajorBank.Dataset.MajorBankDS();
+            OBVEVO.Data.MajorBankDS dataSet = new OBVEVO.Data.MajorBankDS();
             StringBuilder stringBuilder = new StringBuilder();
             stringBuilder.Append("SELECT * ");
             stringBuilder.Append(string.Format("FROM {0} ", "MajorBank"));
@@ -68,7 +68,7 @@ namespace BuildingData
         /// Writes only rows in the Added state; modified or deleted rows in the data set are left
         /// untouched.
         /// </summary>
-        public void Insert(GARTARO.Data.CS.MajorBank.Dataset.MajorBankDS dataSet, IDbTransaction transaction = null)
+        public void Insert(OBVEVO.Data.MajorBankDS dataSet, IDbTransaction transaction = null)
         {
             try
             {
@@ -105,7 +105,7 @@ namespace BuildingData
         /// Saves added, modified and deleted rows in one adapter call; returns without touching the
         /// database when nothing changed.
         /// </summary>
-        public void Update(GARTARO.Data.CS.MajorBank.Dataset.MajorBankDS dataSet, IDbTransaction transaction = null)
+        public void Update(OBVEVO.Data.MajorBankDS dataSet, IDbTransaction transaction = null)
         {
             // The three change sets are only probed to decide which commands to build; the writes
             // go through the full data set below.
@@ -185,7 +185,7 @@ namespace BuildingData
         /// Sends only Deleted rows; the delete command alone is set, so added or modified rows
         /// present in the same data set would make the adapter throw.
         /// </summary>
-        public void Delete(GARTARO.Data.CS.MajorBank.Dataset.MajorBankDS dataSet, IDbTransaction transaction = null)
+        public void Delete(OBVEVO.Data.MajorBankDS dataSet, IDbTransaction transaction = null)
         {
             try
             {

@@ -1901,3 +1901,19 @@ ALTER TABLE Messages ADD COLUMN IF NOT EXISTS reference_id text;
 -- 026 dt
 -- A loaded EFRSB message the data exchange has made its planning task from (ElrolorAppointmentsBO).
 ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS is_processed boolean NOT NULL DEFAULT false;
+
+-- major banks
+-- The registry's list of the major banks, kept by 032's MajorBankBO (MajorBankTableAdapter).
+CREATE TABLE MajorBank (
+    major_bank_id integer PRIMARY KEY,
+    fullname text,
+    shortname text,
+    inn text,
+    ogrn text,
+    okpo text,
+    fio text,
+    address text,
+    address_full text,
+    region text,
+    bik text
+);

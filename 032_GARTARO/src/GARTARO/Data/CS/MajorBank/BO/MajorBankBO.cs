@@ -28,7 +28,7 @@ namespace GARTARO.Data.CS.MajorBank.BO
         /// </summary>
         private static IEnumerable<Кредитная_организация> _majorBanks;
 
-        private Client _client = new Client(Settings.Instance.RbnkLink);
+        private Client _client = new Client(OBVEVO.Common.Settings.Instance.RbnkLink);
 
         private readonly ILog _log = LogManager.GetLogger(typeof(MajorBankBO));
 
