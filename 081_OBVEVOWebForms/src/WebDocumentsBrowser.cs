@@ -2,9 +2,12 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
+using System.Linq;
+using System.Net;
 using System.Text;
 using System.Web.Script.Serialization;
 using System.Windows.Forms;
+using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Interop;
@@ -115,10 +118,10 @@ namespace OBVEVO.WebForms
             FormLookup lookupToPrintDocument = new FormLookup(
                 new LookupSettings("Выбор контрагента",
                 new LookupFilter[] { LSuiteFilters.ContactsAndChildren },
-                TypeLookup.SelectRows));
+                TypeLookup.Lookup));
             if (lookupToPrintDocument.ShowDialog() == DialogResult.OK)
             {
-                IEnumerable<ContactDS.ContactRow> selectedRows = lookupToPrintDocument.MyState.SelectRows<ContactDS.ContactRow>(true);
+                IEnumerable<ContactDS.ContactRow> selectedRows = lookupToPrintDocument.MyState.get_SelectRows(true).Cast<ContactDS.ContactRow>();
                 return new JavaScriptSerializer().Serialize(selectedRows);
             }
             return string.Empty;
@@ -197,7 +200,7 @@ namespace OBVEVO.WebForms
             if (dictSerializedMainContent.ContainsKey("idСобрания"))
             {
                 AssemblyType assemblyType = AssemblyBO.GetAssemblyType(new Guid(dictSerializedMainContent["idСобрания"].ToString()));
-                if (assemblyType == AssemblyType.GeneralMeeting)
+                if (assemblyType == AssemblyType.Creditors)
                 {
                     if (dictSerializedMainContent.ContainsKey("видСобрания") && dictSerializedMainContent["видСобрания"].ToString() == "заочное")
                     {
@@ -208,11 +211,11 @@ namespace OBVEVO.WebForms
                         fileName = "собрания_кредиторов_для";
                     }
                 }
-                if (assemblyType == AssemblyType.CreditorCommittee)
+                if (assemblyType == AssemblyType.Committee)
                 {
                     fileName = "заседания_комитета_кредиторов_для";
                 }
-                if (assemblyType == AssemblyType.WorkersMeeting)
+                if (assemblyType == AssemblyType.Workers)
                 {
                     if (dictSerializedMainContent.ContainsKey("видСобрания") && dictSerializedMainContent["видСобрания"].ToString() == "заочное")
                     {
@@ -223,7 +226,7 @@ namespace OBVEVO.WebForms
                         fileName = "собрания_работников_для";
                     }
                 }
-                if(assemblyType == AssemblyType.PartnersCommittee)
+                if(assemblyType == AssemblyType.Builders)
                 {
                     fileName = "собрания_дольщиков_для";
                 }                
@@ -260,6 +263,27 @@ namespace OBVEVO.WebForms
             _openWordDocumentFunc.Invoke(docFile);
         }
 
+        /// <summary>
+        /// Отправляет данные запроса страницы на заданный адрес и возвращает ответ сервера
+        /// </summary>
+        public string GetResponse(string url, string requestData)
+        {
+            using (var client = new WebClient { Encoding = Encoding.UTF8 })
+            {
+                if (Settings.Instance.AUseProxy)
+                    client.Proxy = new WebProxy(Settings.Instance.AProxyServer, Settings.Instance.AProxyPort);
+                client.Headers[HttpRequestHeader.ContentType] = "application/x-www-form-urlencoded";
+                try
+                {
+                    return client.UploadString(url, requestData);
+                }
+                catch (WebException exception)
+                {
+                    _log.Error(url, exception);
+                    return "Ошибка доступа к удаленному серверу";
+                }
+            }
+        }
 
         public void CloseDialog()
         {

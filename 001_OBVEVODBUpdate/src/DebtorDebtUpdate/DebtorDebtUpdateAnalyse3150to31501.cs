@@ -2,6 +2,7 @@ using System;
 using System.Data;
 using System.Web.Script.Serialization;
 using GARTARO.Data.CS.DebitorDebt.Model;
+using GARTARO.Domain.DebtorDebt;
 using log4net;
 using OBVEVO.Data;
 

@@ -710,7 +710,7 @@ Partial Public Class DeptorsDebtDS
                     ByVal manproc_id As System.Guid,  _
                     ByVal method_implementation As String,  _
                     ByVal not_included As Boolean,  _
-                    ByVal price_sold As Decimal,  _
+                    ByVal price_sold As Double,  _
                     ByVal reason_for_exclusion As String,  _
                     ByVal recepient_pro_json As String,  _
                     ByVal recepients_to_all As Boolean,  _
@@ -888,7 +888,7 @@ Partial Public Class DeptorsDebtDS
             Me.Columns.Add(Me.columnmethod_implementation)
             Me.columnnot_included = New System.Data.DataColumn("not_included", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnnot_included)
-            Me.columnprice_sold = New System.Data.DataColumn("price_sold", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.columnprice_sold = New System.Data.DataColumn("price_sold", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnprice_sold)
             Me.columnreason_for_exclusion = New System.Data.DataColumn("reason_for_exclusion", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnreason_for_exclusion)
@@ -1530,10 +1530,10 @@ Partial Public Class DeptorsDebtDS
             End Set
         End Property
         
-        Public Property price_sold() As Decimal
+        Public Property price_sold() As Double
             Get
                 Try 
-                    Return CType(Me(Me.tableDeptorsDebt.price_soldColumn),Decimal)
+                    Return CType(Me(Me.tableDeptorsDebt.price_soldColumn),Double)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
