@@ -1,9 +1,11 @@
 using System;
+using System.IO;
 using System.Linq;
 using OBVEVO.DBUpdate.AppointmentUpdate;
 using OBVEVO.DBUpdate.ContactUpdate;
 using OBVEVO.DBUpdate.CourtDocumentsUpdate;
 using OBVEVO.DBUpdate.DebtorDebt;
+using OBVEVO.DBUpdate.DebtorDebtUpdate;
 using OBVEVO.DBUpdate.ItemList;
 using OBVEVO.DBUpdate.ManagerProcedureUpdate;
 using OBVEVO.DBUpdate.UserDataExchangeOptionsUpdate;
@@ -170,6 +172,23 @@ public class RowStepTests
             Assert.Equal(0L, db.Scalar("SELECT count(*) FROM Appointments WHERE appointment_end_date IS NULL"));
             Assert.Equal(new DateTime(2020, 5, 3, 18, 0, 0), db.Scalar("SELECT appointment_end_date FROM Appointments WHERE appointment_date = '2020-05-02 10:00'"));
             Assert.Equal(new DateTime(2020, 5, 1, 10, 0, 0), db.Scalar("SELECT appointment_end_date FROM Appointments WHERE appointment_date = '2020-05-01 10:00'"));
+        }
+    }
+
+    [Fact]
+    public void SoldReceivablesTakeTheirPriceFromTheSaleJsonAndNullSumsBecomeZero()
+    {
+        using (var db = new TestDatabase(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql"))))
+        {
+            Guid sold = Guid.NewGuid(), unsold = Guid.NewGuid();
+            db.Execute("INSERT INTO DeptorsDebt (ID, debt_sale) VALUES (@p0, '{\"isSold\":true,\"soldSum\":\"1500\"}'), (@p1, '{\"isSold\":false,\"soldSum\":\"\"}')", sold, unsold);
+
+            new DebtorDebtUpdateAnalyse3150to31501().Update(db.Connection, null);
+
+            Assert.Equal(true, db.Scalar("SELECT item_sold FROM DeptorsDebt WHERE ID = @p0", sold));
+            Assert.Equal(1500m, db.Scalar("SELECT price_sold FROM DeptorsDebt WHERE ID = @p0", sold));
+            Assert.Equal(0m, db.Scalar("SELECT price_sold FROM DeptorsDebt WHERE ID = @p0", unsold));
+            Assert.Equal(0m, db.Scalar("SELECT ExactSumm FROM DeptorsDebt WHERE ID = @p0", unsold));
         }
     }
 }

@@ -83,6 +83,7 @@ namespace OBVEVO.DBUpdate.DebtorDebtUpdate
 
                     DeptorsDebtDS result = new DeptorsDebtDS();
                     IDbDataAdapter adapter = conn.GetAdapter();
+                    adapter.TableMappings.Add("Table", "DeptorsDebt");
                     adapter.SelectCommand = command;
                     adapter.Fill(result);
                     return result;
