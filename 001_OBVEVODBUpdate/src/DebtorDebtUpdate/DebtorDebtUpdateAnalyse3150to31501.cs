@@ -2,6 +2,7 @@ using System;
 using System.Data;
 using System.Web.Script.Serialization;
 using GARTARO.Data.CS.DebitorDebt.Model;
+using GARTARO.Domain.DebtorDebt;
 using log4net;
 using OBVEVO.Data;
 
@@ -82,6 +83,7 @@ namespace OBVEVO.DBUpdate.DebtorDebtUpdate
 
                     DeptorsDebtDS result = new DeptorsDebtDS();
                     IDbDataAdapter adapter = conn.GetAdapter();
+                    adapter.TableMappings.Add("Table", "DeptorsDebt");
                     adapter.SelectCommand = command;
                     adapter.Fill(result);
                     return result;
