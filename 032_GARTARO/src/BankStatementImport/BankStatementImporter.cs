@@ -68,12 +68,12 @@ namespace BankStatementImport
         /// </summary>
         /// <param name="inn">ИНН контрагента.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS GetContactsByInn(string inn)
+        public OBVEVO.Data.ContactDS GetContactsByInn(string inn)
         {
             // An empty or null INN returns an empty set without querying.
             if (string.IsNullOrEmpty(inn))
             {
-                return new GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS();
+                return new OBVEVO.Data.ContactDS();
             }
 
             return this._dbQueryProvider.GetContactByInn(inn);
@@ -86,7 +86,7 @@ namespace BankStatementImport
         /// <returns>См. выше.</returns>
         public string GetContactNameByInn(string inn)
         {
-            GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS ds = this.GetContactsByInn(inn);
+            OBVEVO.Data.ContactDS ds = this.GetContactsByInn(inn);
             // When several contacts share the INN, the first returned one is used.
             if (ds.Contact.Count > 0)
             {
@@ -105,7 +105,7 @@ namespace BankStatementImport
         /// <returns>См. выше.</returns>
         public string GetContactNameById(Guid contactId)
         {
-            GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS ds = this._dbQueryProvider.GetContactById(contactId);
+            OBVEVO.Data.ContactDS ds = this._dbQueryProvider.GetContactById(contactId);
             if (ds.Contact.Count > 0)
             {
                 return this.GetContactDisplayName(ds.Contact.First());
@@ -121,9 +121,9 @@ namespace BankStatementImport
         /// </summary>
         /// <param name="contactId">ID контрагента.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS.ContactRow GetContactRowById(Guid contactId)
+        public OBVEVO.Data.ContactDS.ContactRow GetContactRowById(Guid contactId)
         {
-            GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS ds = this._dbQueryProvider.GetContactById(contactId);
+            OBVEVO.Data.ContactDS ds = this._dbQueryProvider.GetContactById(contactId);
             if (ds.Contact.Count > 0)
             {
                 return ds.Contact.First();
@@ -143,7 +143,7 @@ namespace BankStatementImport
         /// <param name="debtorId">ID дела.</param>
         /// <param name="inn">ИНН контрагента.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetAccountTransactionsByInn(decimal sum, DateTime paymentDate, string numberAccount, Guid debtorId, string inn)
+        public OBVEVO.Data.AccountDS GetAccountTransactionsByInn(decimal sum, DateTime paymentDate, string numberAccount, Guid debtorId, string inn)
         {
             return this._dbQueryProvider.FindDuplicateTransactionsWithInn(sum, paymentDate, numberAccount, debtorId, inn);
         }
@@ -157,17 +157,17 @@ namespace BankStatementImport
         /// <param name="debtorId">ID дела.</param>
         /// <param name="contactDS">Контрагенты.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetAccountTransactionsForContacts(decimal sum, DateTime paymentDate, string numberAccount, Guid debtorId, GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contactDS)
+        public OBVEVO.Data.AccountDS GetAccountTransactionsForContacts(decimal sum, DateTime paymentDate, string numberAccount, Guid debtorId, OBVEVO.Data.ContactDS contactDS)
         {
             // First tries a match on the INN of the first contact only. If that finds nothing, it
             // takes all transactions matching sum, date and account and keeps those whose payer
             // equals one of the contacts' name forms.
             if (contactDS.Contact.Count == 0)
             {
-                return new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
+                return new OBVEVO.Data.AccountDS();
             }
 
-            GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS ds = this._dbQueryProvider.FindDuplicateTransactionsWithInn(sum, paymentDate, numberAccount, debtorId, contactDS.Contact[0].inn);
+            OBVEVO.Data.AccountDS ds = this._dbQueryProvider.FindDuplicateTransactionsWithInn(sum, paymentDate, numberAccount, debtorId, contactDS.Contact[0].inn);
 
             if (ds.AccountTransaction.Count > 0)
             {
@@ -181,7 +181,7 @@ namespace BankStatementImport
                 // Iterates backwards so that removing a row does not shift rows not yet visited.
                 for (int i = ds.AccountTransaction.Count - 1; i >= 0; i--)
                 {
-                    GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS.AccountTransactionRow accountTransactionRow = ds.AccountTransaction[i];
+                    OBVEVO.Data.AccountDS.AccountTransactionRow accountTransactionRow = ds.AccountTransaction[i];
                     // Case is ignored by lowering both sides. Otherwise the comparison is exact
                     // equality with one of the generated name forms.
                     string payerName = accountTransactionRow.payer.ToLower();
@@ -199,10 +199,10 @@ namespace BankStatementImport
         /// name, plus the display name itself when it differs from both. The list may hold
         /// duplicates across contacts.
         /// </summary>
-        private List<string> GetPersonalNames(GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contactDS)
+        private List<string> GetPersonalNames(OBVEVO.Data.ContactDS contactDS)
         {
             var personalNames = new List<string>();
-            foreach (GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS.ContactRow row in contactDS.Contact)
+            foreach (OBVEVO.Data.ContactDS.ContactRow row in contactDS.Contact)
             {
                 string shortname = this.GetContactDisplayName(row);
 
@@ -221,7 +221,7 @@ namespace BankStatementImport
             return personalNames;
         }
 
-        public string GetContactDisplayName(GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS.ContactRow row)
+        public string GetContactDisplayName(OBVEVO.Data.ContactDS.ContactRow row)
         {
             string shortName;
             // For personal contacts, missing name parts count as empty. For example, "A", "B", "C"
@@ -253,9 +253,9 @@ namespace BankStatementImport
         /// <param name="date">Дата фйла.</param>
         /// <param name="debtorId">ID дела.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetAccountTransactionsForInn(string inn, decimal sum, DateTime date, Guid debtorId)
+        public OBVEVO.Data.AccountDS GetAccountTransactionsForInn(string inn, decimal sum, DateTime date, Guid debtorId)
         {
-            GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contactDS = this.GetContactsByInn(inn);
+            OBVEVO.Data.ContactDS contactDS = this.GetContactsByInn(inn);
 
             // The time part is dropped so only the calendar day is matched.
             return this.GetAccountTransactionsForContactSet(contactDS, sum, date.Date, debtorId);
@@ -269,16 +269,16 @@ namespace BankStatementImport
         /// <param name="date">Дата фйла.</param>
         /// <param name="debtorId">ID дела.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetAccountTransactionsForContactSet(GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contactDS, decimal sum, DateTime date, Guid debtorId)
+        public OBVEVO.Data.AccountDS GetAccountTransactionsForContactSet(OBVEVO.Data.ContactDS contactDS, decimal sum, DateTime date, Guid debtorId)
         {
             // Same two-step search as GetAccountTransactionsForContacts, against unconfirmed
             // outcomes with no account filter.
             if (contactDS.Contact.Count == 0)
             {
-                return new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
+                return new OBVEVO.Data.AccountDS();
             }
 
-            GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS ds = this._dbQueryProvider.GetUnconfirmedOutcomesByInn(sum, date.Date, debtorId, contactDS.Contact[0].inn);
+            OBVEVO.Data.AccountDS ds = this._dbQueryProvider.GetUnconfirmedOutcomesByInn(sum, date.Date, debtorId, contactDS.Contact[0].inn);
 
             if (ds.AccountTransaction.Count > 0)
             {
@@ -291,7 +291,7 @@ namespace BankStatementImport
                 List<string> personalNamesList = this.GetPersonalNames(contactDS);
                 for (int i = ds.AccountTransaction.Count - 1; i >= 0; i--)
                 {
-                    GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS.AccountTransactionRow accountTransactionRow = ds.AccountTransaction[i];
+                    OBVEVO.Data.AccountDS.AccountTransactionRow accountTransactionRow = ds.AccountTransaction[i];
                     if (!personalNamesList.Contains(accountTransactionRow.payer.ToLower()))
                     {
                         ds.AccountTransaction.RemoveAccountTransactionRow(accountTransactionRow);
@@ -307,7 +307,7 @@ namespace BankStatementImport
         /// </summary>
         /// <param name="debtorId">ID дела.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.DeptorAccountDS GetDeptorAccounts(Guid debtorId)
+        public OBVEVO.Data.DeptorAccountDS GetDeptorAccounts(Guid debtorId)
         {
             return this._dbQueryProvider.GetDeptorAccounts(debtorId);
         }
@@ -317,7 +317,7 @@ namespace BankStatementImport
         /// </summary>
         /// <param name="debtorId">ID дела.</param>
         /// <returns>См. выше.</returns>
-        public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetAccounts(Guid debtorId)
+        public OBVEVO.Data.AccountDS GetAccounts(Guid debtorId)
         {
             return this._dbQueryProvider.GetAccounts(debtorId);
         }
@@ -369,11 +369,11 @@ namespace BankStatementImport
         /// </summary>
         /// <param name="contactDS">Контрагенты.</param>
         /// <param name="tr">тр.</param>
-        public void SaveContacts(GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contactDS, IDbTransaction tr = null)
+        public void SaveContacts(OBVEVO.Data.ContactDS contactDS, IDbTransaction tr = null)
         {
             // Only rows in the Added state are saved; modified or deleted rows are ignored. With
             // no added rows, nothing touches the database.
-            GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS data = (GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS)contactDS.GetChanges(DataRowState.Added);
+            OBVEVO.Data.ContactDS data = (OBVEVO.Data.ContactDS)contactDS.GetChanges(DataRowState.Added);
             if (data == null || data.Contact.Count == 0)
             {
                 return;
@@ -389,7 +389,7 @@ namespace BankStatementImport
                     transaction = this._connection.BeginTransaction(IsolationLevel.ReadCommitted);
                 }
 
-                foreach (GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS.ContactRow row in data.Contact)
+                foreach (OBVEVO.Data.ContactDS.ContactRow row in data.Contact)
                 {
                     // The contact and its log entry share one transaction. In an owned
                     // transaction, a failure on any row rolls back every row of this call.
@@ -424,11 +424,11 @@ namespace BankStatementImport
                 throw new ArgumentNullException("operation");
             }
 
-            GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS.ContactRow rowContact = this.GetContactRowById(contactId);
+            OBVEVO.Data.ContactDS.ContactRow rowContact = this.GetContactRowById(contactId);
             this.FillEntryContact(operation, rowContact);
         }
 
-        public void FillEntryContact(BankStatementRow operation, GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS.ContactRow rowContact)
+        public void FillEntryContact(BankStatementRow operation, OBVEVO.Data.ContactDS.ContactRow rowContact)
         {
             if (operation == null)
             {

@@ -36,9 +36,9 @@ namespace DebtorAccounts
 		/// </summary>
 		/// <param name="inn">ИНН.</param>
 		/// <returns>БД с контрагентом.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS GetContactByInn(string inn)
+		public OBVEVO.Data.ContactDS GetContactByInn(string inn)
 		{
-			GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contacts = new GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS();
+			OBVEVO.Data.ContactDS contacts = new OBVEVO.Data.ContactDS();
 			System.Data.IDbDataAdapter adapter = GARTARO.Data.CS.Common.CreateDataAdapter(connection);
 			// The adapter fills the default "Table" result, so mapping it to "Contact" makes the
 			// rows land in the typed table of ContactDS and not in a new table.
@@ -69,9 +69,9 @@ namespace DebtorAccounts
 		/// </summary>
 		/// <param name="contactId">ID контрагента.</param>
 		/// <returns>БД с контрагентом.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS GetContactById(System.Guid contactId)
+		public OBVEVO.Data.ContactDS GetContactById(System.Guid contactId)
 		{
-			GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS contacts = new GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS();
+			OBVEVO.Data.ContactDS contacts = new OBVEVO.Data.ContactDS();
 			System.Data.IDbDataAdapter adapter = GARTARO.Data.CS.Common.CreateDataAdapter(connection);
 			adapter.TableMappings.Add("Table", "Contact");
 			try
@@ -100,9 +100,9 @@ namespace DebtorAccounts
 		/// <param name="docnum">Номер документа.</param>
 		/// <param name="accountId">ID счёта учетной группы.</param>
 		/// <returns>БД с поступлениями/списаниями.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS FindDuplicateTransactions(decimal sum, System.DateTime date, string docnum, System.Guid accountId)
+		public OBVEVO.Data.AccountDS FindDuplicateTransactions(decimal sum, System.DateTime date, string docnum, System.Guid accountId)
 		{
-			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
+			OBVEVO.Data.AccountDS transactions = new OBVEVO.Data.AccountDS();
 			System.Data.IDbDataAdapter adapter = GARTARO.Data.CS.Common.CreateDataAdapter(connection);
 			// The mapping must name the typed table, or Fill creates a separate "Table" and
 			// MakeAmountsPositive finds no rows.
@@ -151,9 +151,9 @@ namespace DebtorAccounts
 		/// <param name="accountId">ID счёта учетной группы.</param>
 		/// <param name="payerInn">ИНН.</param>
 		/// <returns>БД с поступлениями/списаниями.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS FindDuplicateTransactionsWithInn(decimal sum, System.DateTime date, string docnum, System.Guid accountId, string payerInn)
+		public OBVEVO.Data.AccountDS FindDuplicateTransactionsWithInn(decimal sum, System.DateTime date, string docnum, System.Guid accountId, string payerInn)
 		{
-			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
+			OBVEVO.Data.AccountDS transactions = new OBVEVO.Data.AccountDS();
 			System.Data.IDbDataAdapter adapter = GARTARO.Data.CS.Common.CreateDataAdapter(connection);
 			adapter.TableMappings.Add("Table", "AccountTransaction");
 			try
@@ -188,7 +188,7 @@ namespace DebtorAccounts
 		/// <param name="date">Дата платежа.</param>
 		/// <param name="accountId">ID учётной группы.</param>
 		/// <returns>БД с поступлениями/списаниями.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetUnconfirmedOutcomes(decimal sum, System.DateTime date, System.Guid accountId)
+		public OBVEVO.Data.AccountDS GetUnconfirmedOutcomes(decimal sum, System.DateTime date, System.Guid accountId)
 		{
 			System.Text.StringBuilder queryBuilder = new System.Text.StringBuilder();
 			string selectPart = "SELECT T.* FROM AccountTransaction T ";
@@ -216,7 +216,7 @@ namespace DebtorAccounts
 			queryBuilder.Append(selectPart);
 			queryBuilder.Append(joinPart);
 			queryBuilder.Append(wherePart);
-			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
+			OBVEVO.Data.AccountDS transactions = new OBVEVO.Data.AccountDS();
 			try
 			{
 				using (System.Data.IDbCommand command = connection.CreateCommand())
@@ -248,7 +248,7 @@ namespace DebtorAccounts
 		/// <param name="accountId">ID учётной группы.</param>
 		/// <param name="payerInn">ИНН.</param>
 		/// <returns>БД с поступлениями/списаниями.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetUnconfirmedOutcomesByInn(decimal sum, System.DateTime date, System.Guid accountId, string payerInn)
+		public OBVEVO.Data.AccountDS GetUnconfirmedOutcomesByInn(decimal sum, System.DateTime date, System.Guid accountId, string payerInn)
 		{
 			System.Text.StringBuilder queryBuilder = new System.Text.StringBuilder();
 			string selectPart = "SELECT T.* FROM AccountTransaction T ";
@@ -269,7 +269,7 @@ namespace DebtorAccounts
 			queryBuilder.Append(selectPart);
 			queryBuilder.Append(joinPart);
 			queryBuilder.Append(wherePart);
-			GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS transactions = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
+			OBVEVO.Data.AccountDS transactions = new OBVEVO.Data.AccountDS();
 			try
 			{
 				using (System.Data.IDbCommand command = connection.CreateCommand())
@@ -298,9 +298,9 @@ namespace DebtorAccounts
 		/// Сделать суммы в таблице положительными.
 		/// </summary>
 		/// <param name="transactions">БД с транзакциями.</param>
-		private void MakeAmountsPositive(GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS transactions)
+		private void MakeAmountsPositive(OBVEVO.Data.AccountDS transactions)
 		{
-			foreach (GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS.AccountTransactionRow row in transactions.AccountTransaction)
+			foreach (OBVEVO.Data.AccountDS.AccountTransactionRow row in transactions.AccountTransaction)
 			{
 				if (!row.IsamountNull())
 				{
@@ -365,7 +365,7 @@ namespace DebtorAccounts
 		/// </summary>
 		/// <param name="manprocId">ID процедуры.</param>
 		/// <returns>БД со счетами должника и связанными контрагентами.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.DeptorAccountDS GetDeptorAccounts(System.Guid manprocId)
+		public OBVEVO.Data.DeptorAccountDS GetDeptorAccounts(System.Guid manprocId)
 		{
 			// Only accounts that are not closed are returned. The bank contact's lastname is
 			// exposed as _bank_name, which must match the column in DeptorAccountDS.
@@ -376,7 +376,7 @@ namespace DebtorAccounts
 				{
 					command.CommandText = query;
 					GARTARO.Data.CS.Common.AddParameter(command, "@manproc_id", manprocId);
-					GARTARO.Data.CS.ImportBankStatement.DataSet.DeptorAccountDS accounts = new GARTARO.Data.CS.ImportBankStatement.DataSet.DeptorAccountDS();
+					OBVEVO.Data.DeptorAccountDS accounts = new OBVEVO.Data.DeptorAccountDS();
 					System.Data.IDbDataAdapter adapter = GARTARO.Data.CS.Common.CreateDataAdapter(connection);
 					adapter.TableMappings.Add("Table", "DeptorAccount");
 					adapter.SelectCommand = command;
@@ -394,7 +394,7 @@ namespace DebtorAccounts
 		/// </summary>
 		/// <param name="manprocId">ID процедуры.</param>
 		/// <returns>БД с учётными группами.</returns>
-		public GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS GetAccounts(System.Guid manprocId)
+		public OBVEVO.Data.AccountDS GetAccounts(System.Guid manprocId)
 		{
 			string query = "SELECT * FROM Account WHERE manproc_id = @manproc_id";
 			try
@@ -403,7 +403,7 @@ namespace DebtorAccounts
 				{
 					command.CommandText = query;
 					GARTARO.Data.CS.Common.AddParameter(command, "@manproc_id", manprocId);
-					GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS accounts = new GARTARO.Data.CS.ImportBankStatement.DataSet.AccountDS();
+					OBVEVO.Data.AccountDS accounts = new OBVEVO.Data.AccountDS();
 					System.Data.IDbDataAdapter adapter = GARTARO.Data.CS.Common.CreateDataAdapter(connection);
 					adapter.TableMappings.Add("Table", "Account");
 					adapter.SelectCommand = command;
@@ -897,7 +897,7 @@ namespace DebtorAccounts
 		/// </summary>
 		/// <param name="contactRow">Строка данных о контрагенте.</param>
 		/// <param name="transaction">Текущая транзакция.</param>
-		public void InsertContact(GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS.ContactRow contactRow, System.Data.IDbTransaction transaction = null)
+		public void InsertContact(OBVEVO.Data.ContactDS.ContactRow contactRow, System.Data.IDbTransaction transaction = null)
 		{
 			// The row must supply contact_id, type_id and the other fields passed directly. Only
 			// firstname and middlename go through DbValue.
@@ -935,7 +935,7 @@ namespace DebtorAccounts
 		/// <param name="authorId">ID автора (пользователя).</param>
 		/// <param name="contactRow">Строка данных о контрагенте.</param>
 		/// <param name="transaction">Текущая транзакция.</param>
-		public void InsertContactLog(System.Guid manprocId, System.Guid authorId, GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS.ContactRow contactRow, System.Data.IDbTransaction transaction = null)
+		public void InsertContactLog(System.Guid manprocId, System.Guid authorId, OBVEVO.Data.ContactDS.ContactRow contactRow, System.Data.IDbTransaction transaction = null)
 		{
 			string query = "\r\nINSERT INTO Logs (\r\n  logs_id, date_change, act_event, author,\r\n  manproc_id, description, name_section, id_record,\r\n  name_table\r\n) VALUES (\r\n  @logs_id, @date_change, @act_event, @author,\r\n  @manproc_id, @description, @name_section, @id_record,\r\n  @name_table\r\n)";
 			try
@@ -971,7 +971,7 @@ namespace DebtorAccounts
 		/// </summary>
 		/// <param name="contact">ДиС контрагента.</param>
 		/// <returns>Описание контрагента для журнала.</returns>
-		private string BuildContactDescription(GARTARO.Data.CS.ImportBankStatement.DataSet.ContactDS.ContactRow contact)
+		private string BuildContactDescription(OBVEVO.Data.ContactDS.ContactRow contact)
 		{
 			System.Text.StringBuilder description = new System.Text.StringBuilder();
 			// Individuals are described by last, first and middle name joined with spaces, with
