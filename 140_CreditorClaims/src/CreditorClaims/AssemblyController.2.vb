@@ -10,7 +10,7 @@ Imports OBVEVO.Domain.CreditorMeetings.Agenda
 Imports OBVEVO.Domain.CreditorMeetings.Member
 Imports OBVEVO.UIBase.Lookup
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
     Partial Public Class AssemblyController
         Inherits GridViewBase
 
@@ -62,15 +62,6 @@ Namespace CreditorClaims
             End If
         End Function
 
-        Public Function GetAssembliesForManProc() As String
-            Logger.WarnFormat("AssemblyController - начали выполнение GetAssembliesForManProc")
-            Logger.WarnFormat("AssemblyController - внутри GetAssembliesForManProc начали получать тип собрания")
-            ' The type is set from the current section first, so the list matches the section
-            ' shown.
-            SetAssemblyType()
-            Logger.WarnFormat("AssemblyController - внутри GetAssembliesForManProc закончили получать тип собрания")
-            Return Model.Assembly.JsonDBFactory.GetAssemblyListByManProcByType(AMAState.ManProcId, AssemblyType)
-        End Function
 
         Public Function GetAssemblyListByManProcByType() As String
             Logger.WarnFormat("AssemblyController - начали выполнение GetAssemblyListByManProcByType")
@@ -79,19 +70,6 @@ Namespace CreditorClaims
             Return Model.Assembly.JsonDBFactory.GetAssemblyListByManProcByType(AMAState.ManProcId, AssemblyType)
         End Function
 
-        Public Function SelectNotificationContacts() As String
-            ' Several contacts can be picked here, while SelectNotificationContact allows only
-            ' one.
-            Dim ls = New LookupSettings("Выбор контрагента", {LSuiteFilters.ContactsAndChildren}, TypeLookup.Contact) With {
-                 .IsMultiSelect = True
-            }
-            Dim fl = New StandartLookup.FormLookup(ls)
-            If fl.ShowDialog() = DialogResult.OK Then
-                Return Model.Assembly.JsonDBFactory.NotificationContactsSelectedInLookup(fl.MyState.SelectRows(True).Cast(Of ContactDS.ContactRow)())
-            Else
-                Return Nothing
-            End If
-        End Function
 
         Public Function GetCommCreditorMembersJson(assemblyid As Guid, ueInfoText As String) As String
             Dim uniq = assemblyid
@@ -126,56 +104,6 @@ Namespace CreditorClaims
         ''' Получение комитета кредиторов из последнего собрания по типу и процедуре
         ''' Если нет собраний создания - то получение из последнего собрания по типу и процедуре
         ''' </summary>
-        Public Function GetCommCreditorsFromAssemblies(manprocID As Guid, Optional ByRef selmeeting As Meeting = Nothing) As CommCreditorMember()
-            Logger.WarnFormat("AssemblyController - начали выполнение GetCommCreditorsFromAssemblies")
-
-            ' Guid.Empty means no current meeting, so no committee meeting is excluded.
-            Dim CurrentAssemblyId = If(IsNothing(selmeeting), Guid.Empty, selmeeting.Id)
-
-            Dim allBuildersAssemblies As DataTable
-            If AMAState.IsBuilderDeptor Then
-                Logger.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - начали получать собрания по типу и процедуре - застройщик")
-                allBuildersAssemblies = AssemblyBO.GetAssembliesByTypeAndManProcID(manprocID, AssemblyType.Builder)
-                Logger.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - закончили получать собрания по типу и процедуре - застройщик")
-            Else
-                Logger.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - начали получать собрания по типу и процедуре - обычный")
-                allBuildersAssemblies = AssemblyBO.GetAssembliesByTypeAndManProcID(manprocID, AssemblyType.Creditor)
-                Logger.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - закончили получать собрания по типу и процедуре - обычный")
-            End If
-
-            Logger.WarnFormat("AssemblyController внутри GetCommCreditorsFromAssemblies - начали получать собрания по типу и процедуре  - КК")
-            ' Committee meetings are read before the current one is removed from the list, so
-            ' removal only affects this local table.
-            Dim assemblies As DataTable = AssemblyBO.GetAssembliesByTypeAndManProcID(manprocID, AssemblyType.CommCreditor)
-
-            'Доработка состоит в том, чтобы не засинхронизировать текущий комитет кредиторов, если он уже был синхронизирован
-            If CurrentAssemblyId <> Guid.Empty Then
-                ' Rows.Find needs the table to have a primary key. The lookup treats the meeting
-                ' id as that key.
-                Dim CurrentAssemblyIsCommitee = assemblies.Rows.Find(CurrentAssemblyId)
-                If Not CurrentAssemblyIsCommitee Is Nothing Then
-                    assemblies.Rows.Remove(CurrentAssemblyIsCommitee)
-                End If
-            End If
-
-            Logger.WarnFormat("AssemblyController внутри GetCommCreditorsFromAssemblies - закончили получать собрания по типу и процедуре  - КК")
-
-
-            'Если есть хоть одно собрание с выбором членов комитета кредиторов
-            'То получаем последнего члена коммитета
-            If assemblies.Rows.Count > 0 Then
-                Logger.WarnFormat("AssemblyController - закончили выполнение GetCommCreditorsFromAssemblies")
-                Return ResetCommCreditorsFromAssembly(assemblies, selmeeting)
-
-
-            ElseIf allBuildersAssemblies.Rows.Count > 0 Then
-                Logger.WarnFormat("AssemblyController - закончили выполнение GetCommCreditorsFromAssemblies")
-                Return ParseCommCreditorsFromLastAssembly(allBuildersAssemblies)
-            Else
-                Logger.WarnFormat("AssemblyController - закончили выполнение GetCommCreditorsFromAssemblies")
-                Return {}
-            End If
-        End Function
 
         Public Function ResetCommCreditorsFromAssembly(assemblies As DataTable, ByRef selmeeting As Meeting) As CommCreditorMember()
             Logger.WarnFormat("AssemblyController - начали выполнение GetCommCreditorsFromLastAssemblyCommCreditors")
@@ -278,15 +206,6 @@ Namespace CreditorClaims
         ''' <summary>
         ''' A copied contact always starts unchecked.
         ''' </summary>
-        Public Function ToNotifyMember(Sum As CreditorMember) As NotifyMember
-            Return New NotifyMember With {
-                .IsChecked = False,
-                .Id = Sum.Id,
-                .FullName = Sum.FullName,
-                .Address = Sum.Address,
-                .Passport = Sum.Passport
-            }
-        End Function
 
         Public Function ParseCommCreditorsFromLastAssembly(assemblies As DataTable) As CommCreditorMember()
             Dim CommCreditorMembersFromLastAssembly As New List(Of CommCreditorMember)
@@ -374,15 +293,6 @@ Namespace CreditorClaims
             Return CommCreditorMembersFromLastAssembly.ToArray
         End Function
 
-        Public Function SelectNotificationContact() As String
-            Dim ls = New LookupSettings("Выбор контрагента", {LSuiteFilters.ContactsAndChildren}, TypeLookup.Contact)
-            Dim fl = New StandartLookup.FormLookup(ls)
-            If fl.ShowDialog() = DialogResult.OK Then
-                Return Model.Assembly.JsonDBFactory.NotificationContactSelectedInLookup(fl.MyState.SelectRows(True).Cast(Of ContactDS.ContactRow)())
-            Else
-                Return Nothing
-            End If
-        End Function
 
 
         Public Function EditNotificationMember(jsonCreditor As String) As String
@@ -429,26 +339,7 @@ Namespace CreditorClaims
             Return Model.Assembly.JsonDBFactory.GetFIODirectorAndAddress(AMAState.DebtorID)
         End Function
 
-        Public Function GetVoteMembersJson(jsonDateForMembers As String) As String
-            Logger.WarnFormat("AssemblyController начали выполнение GetCreditorsForMembers")
-            Dim dateForMembers = JsonConvert.DeserializeObject(Of DateTime)(jsonDateForMembers)
-            ' _meetingController must already be assigned. It is rebuilt when the active procedure
-            ' changed, so members never come from another procedure.
-            If _meetingController.ManprocId <> AMAState.ManProcId Then
-                _meetingController = New CreditorMeetingController(OBVEVO.Data.DB.g_Connection, AMAState.IsBuilderDeptor, AMAState.ManProcId, Nothing)
-            End If
-            ' The meeting id comes from the cache set by GetAssemblyJsonAndSetCache.
-            Return JsonConvert.SerializeObject(_meetingController.GetVoteMembers(CurrentState.AssemblySourceCache.AssemblyID, dateForMembers))
-        End Function
 
-        Public Function GetGroupVoteMembersJson(datefromcurr As String) As String
-            Logger.WarnFormat("AssemblyController начали выполнение GetGroupClaimsForMembers")
-            Dim datcurr = JsonConvert.DeserializeObject(Of Date)(datefromcurr)
-            If _meetingController.ManprocId <> AMAState.ManProcId Then
-                _meetingController = New CreditorMeetingController(OBVEVO.Data.DB.g_Connection, AMAState.IsBuilderDeptor, AMAState.ManProcId, Nothing)
-            End If
-            Return JsonConvert.SerializeObject(_meetingController.GetGroupVoteMembers(CurrentState.AssemblySourceCache.AssemblyID, datcurr))
-        End Function
 
         Public Function GetGroupClaimsBuildersCreditorsForMembers(datefromcurr As String, dificationId As Guid) As String
             Logger.WarnFormat("AssemblyController начали выполнение GetGroupClaimsBuildersCreditorsForMembers")
@@ -458,15 +349,6 @@ Namespace CreditorClaims
         End Function
 
 
-        Public Function GetNotificationMembersJson(jsonDateForNotification As String) As String
-            Logger.WarnFormat("AssemblyController начали выполнение GetCreditorsForNotification")
-            Dim dateForNotification = JsonConvert.DeserializeObject(Of DateTime)(jsonDateForNotification)
-
-            If _meetingController.ManprocId <> AMAState.ManProcId Then
-                _meetingController = New CreditorMeetingController(OBVEVO.Data.DB.g_Connection, AMAState.IsBuilderDeptor, AMAState.ManProcId, Nothing)
-            End If
-            Return JsonConvert.SerializeObject(_meetingController.GetNotificationMembers(CurrentState.AssemblySourceCache.AssemblyID, dateForNotification))
-        End Function
 
         Public Function GetWorkersForNotification(jsonDateForNotification As String) As String
             Logger.WarnFormat("AssemblyController начали выполнение GetWorkersForNotification")

@@ -23,7 +23,7 @@ Imports OBVEVO.Common
 Imports OBVEVO.Domain.DTO
 Imports System.Data.Common
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 	Partial Public Class AssemblyController
 		Inherits GridViewBase
 

@@ -10,7 +10,7 @@ Imports OBVEVO.Domain.CreditorMeetings
 Imports OBVEVO.Domain.CreditorMeetings.Delivery
 Imports OBVEVO.Domain.CreditorMeetings.Member
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 
     Partial Public Class AssemblyController
         Inherits GridViewBase
@@ -657,10 +657,6 @@ Namespace CreditorClaims
             Return OBVEVO.Model.Assembly.JsonDBFactory.GetDebtorAddress(AMAState.DebtorID)
         End Function
 
-        Public Function GetManagerWorkAddress() As String
-            Logger.WarnFormat("AssemblyController начали выполнение GetManagerWorkAddress")
-            Return OBVEVO.Model.Assembly.JsonDBFactory.GetManagerWorkAddress(WorkspaceState.CurrentManagerId)
-        End Function
 
     End Class
 

@@ -15,7 +15,7 @@ Imports GARTARO.CreditorMeetings.Core.Interfaces
 Imports GARTARO.Data.CS
 Imports GARTARO.Data.CS.CreditorMeeting
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 Partial Public Class AssemblyController
     Inherits GridViewBase
 
@@ -116,10 +116,6 @@ Partial Public Class AssemblyController
     End Function
 
 
-    Public Function GetJudgeInfo() As String
-        Logger.WarnFormat("AssemblyController начали выполнение GetJudgeInfo")
-        Return JsonDBFactory.GetJudgeInfo(AMAState.ManProcId)
-    End Function
 
     Private Function GetMemberTypeByStatus(status As String) As String
         Logger.WarnFormat("AssemblyController - начали выполнение GetMemberTypeByStatus")
@@ -164,20 +160,8 @@ Partial Public Class AssemblyController
         Return JsonDBFactory.GetDefaultReceptionTimeJson(WorkspaceState.CurrentManagerId)
     End Function
 
-    Public Sub SetDefaultReceptionTime(value As String, id As String)
-        Logger.WarnFormat("AssemblyController начали выполнение SetDefaultReceptionTime")
-        JsonDBFactory.SetDefaultReceptionTime(WorkspaceState.CurrentManagerId, value, id)
-    End Sub
 
-    Public Function GetRosreestr() As String
-        Logger.WarnFormat("AssemblyController начали выполнение GetRosreestr")
-        Return JsonDBFactory.GetRosreestr(AMAState.DebtorID, AMAState.ManProcId)
-    End Function
 
-    Public Sub SaveRosreestr(json As String)
-        Logger.WarnFormat("AssemblyController начали выполнение SaveRosreestr")
-        JsonDBFactory.SaveRosreestr(AMAState.ManProcId, json)
-    End Sub
 
     Public Function GetCountWorker() As String
         Logger.WarnFormat("AssemblyController начали выполнение GetCountWorker")
@@ -189,20 +173,6 @@ Partial Public Class AssemblyController
         workerForm.ShowDialog()
     End Sub
 
-    Public Function GetHolidaysByDate(year As Integer, month As Integer) As String
-        Logger.WarnFormat("AssemblyController начали выполнение GetHolidaysByDate")
-        Dim wcm As New WorkCalendarManager(Settings.Instance.AConnectedFMRoot)
-        Dim indexYear = wcm.GetCalendarIndexByYear(year)
-        ' A year missing from the work calendar yields an empty JSON array rather than an error.
-        If indexYear = -1 Then
-            Return "[]"
-        End If
-
-        Logger.WarnFormat("AssemblyController закончили выполнение GetHolidaysByDate")
-        ' The month is passed through unchanged, so it must use the numbering GetHolidaysInMonth
-        ' expects.
-        Return JsonConvert.SerializeObject(wcm.Years(indexYear).GetHolidaysInMonth(month))
-    End Function
 
     Public Sub SendReportStatistic()
         ' If the base controller does not implement MainController, no statistic is sent and no
@@ -227,38 +197,6 @@ Partial Public Class AssemblyController
         End If
     End Sub
 
-    Public Sub SendAssemblyStatistics(isNew As Boolean)
-        ' Unlike the three senders above, this one does not check the cast. DirectCast throws
-        ' InvalidCastException if the instance does not implement MainController.
-        Dim baseController = DirectCast(AMABaseController.Instance, MainController)
-        If (isNew) Then
-            baseController.DoSendStatisticToDatamart(DMStatisticSections.DMCreateNewAssembly, Nothing)
-        Else
-            baseController.DoSendStatisticToDatamart(DMStatisticSections.DMOpenAssembly, Nothing)
-        End If
-        ' This statistic is sent in addition to the create or open statistic, not instead of it.
-        If (Me.AssemblyType = BO.AssemblyType.AutomateGatheringDocument) Then
-            baseController.DoSendStatisticToDatamart(DMStatisticSections.DMAutomationAssembly, Nothing)
-        End If
-
-        If (Me.AssemblyType = BO.AssemblyType.ОтчетПоПроцедуре) Then
-            Dim procedureDS As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
-
-            ' If the procedure has no row, the report statistic is skipped without error.
-            If (procedureDS.ManagerProcedure.Count > 0) Then
-                Dim row = procedureDS.ManagerProcedure(0)
-                Dim ids As Guid() = {
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew),
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew),
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring),
-                    DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)}
-                ' The liquidation-report statistic is counted only for these four procedure types.
-                If ids.Contains(row.procedure_id) Then
-                    baseController.DoSendStatisticToDatamart(DMStatisticSections.DMOutputCreateEndLiquidation, Nothing)
-                End If
-            End If
-        End If
-    End Sub
 
 
     Public Sub OpenInBrowser(url As String)
@@ -267,39 +205,9 @@ Partial Public Class AssemblyController
         System.Diagnostics.Process.Start("iexplore.exe", url)
     End Sub
 
-    Public Function GetRepresentatives(creditorContactIdText As String) As String
-        Try
-            ' A malformed identifier, like any other failure here, is logged and ends in "[]". The
-            ' page always gets an array back.
-            Dim creditorContactId = Guid.Parse(creditorContactIdText)
-            Dim listRepresentative =
-                    DirectCast(New CreditorRepresentativeController(DB.g_Connection), ICreditorRepresentativeController).GetByDebtorIdByCreditorContactId(AMAState.DebtorID, creditorContactId)
-            Dim result As String = JsonConvert.SerializeObject(listRepresentative)
-            Return result
-        Catch ex As Exception
-            TypeLogger.ErrorFormat("Ошибка получении списка представителей: {0}", ex)
-        End Try
-        Return "[]"
-    End Function
-
-    Public Function CreateRepresentative2(json As String) As String
-        ' The statistic is sent before the JSON is parsed, so it is recorded even when creation
-        ' fails.
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DMGetListRepresentative, Nothing)
-        Dim CreditorRepControler As New CreditorRepresentativeController(DB.g_Connection)
-        Dim creditorRepresentativeRegister As CreditorRepresentativeRegister = JsonConvert.DeserializeObject(Of CreditorRepresentativeRegister)(json)
-        Dim new_record_id = DirectCast(CreditorRepControler, ICreditorRepresentativeController).CreateRepresentative(creditorRepresentativeRegister, AMAState.DebtorID, AMAState.ManProcId)
-        ' The page receives the new record identifier as a JSON value, not as a bare string.
-        Dim resultJson As String = JsonConvert.SerializeObject(new_record_id)
-        Return resultJson
-    End Function
 
 
-    Public Function DeleteRepresentative(representativeId As Guid) As Boolean
-        Dim CreditorRepControler As New CreditorRepresentativeController(DB.g_Connection)
-        Dim result As Boolean = DirectCast(CreditorRepControler, ICreditorRepresentativeController).DeleteRepresentativeById(representativeId)
-        Return result
-    End Function
+
 
     Public Function SelectCreditors() As String
         Dim result As String
@@ -352,26 +260,7 @@ Partial Public Class AssemblyController
         End If
     End Sub
 
-    Public Function GetShowInManagerReport(assemblyId As Guid) As Boolean
-        ' An empty id means the meeting is not saved yet. The flag then reads as False without a
-        ' database call.
-        If assemblyId <> Guid.Empty Then
-            Return AssemblyBO.GetShowInManagerReportValue(assemblyId)
-        Else
-            Return False
-        End If
-    End Function
 
-    Public Sub SetShowInManagerReport(show As Boolean, assemblyId As Guid)
-        ' For an unsaved meeting the value is silently dropped.
-        If assemblyId <> Guid.Empty Then
-            AssemblyBO.UpdateShowInManagerReportValue(show, assemblyId)
-            ' Statistics are counted only when the flag is turned on, never when it is cleared.
-            If show = True Then
-                DoSendStatisticToDatamart(DMStatisticSections.DMShowInManagerReport, Nothing)
-            End If
-        End If
-    End Sub
 
 End Class
 End Namespace

@@ -1,4 +1,4 @@
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 Partial Public Class AssemblyController
     Inherits GridViewBase
 

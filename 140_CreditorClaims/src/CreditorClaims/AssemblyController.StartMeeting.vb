@@ -12,7 +12,7 @@ Imports OBVEVO.Data
 Imports OBVEVO.Domain.CreditorMeetings.Document
 Imports OBVEVO.UIBase
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
     Partial Public Class AssemblyController
 
         Inherits GridViewBase
@@ -71,23 +71,11 @@ Namespace CreditorClaims
         ''' </summary>
         ''' <param name="banAny">True - генерировать все документы в одном пакете. 
         ''' False  - разбить по лицам, которые еще не получили уведомление ранее, в пределах интервала.</param>
-        Public Sub SetDocumentsGenerationType(banAny As Boolean)
-            Logger.WarnFormat("AssemblyController начали выполнение SetDocumentsGenerationType")
-            ' This is one shared setting. True puts all documents in one package, and False splits
-            ' them by people not yet notified within the interval.
-            Settings.Instance.ASomeContactInPackage = banAny
-            Logger.WarnFormat("AssemblyController закончили выполнение SetDocumentsGenerationType")
-        End Sub
 
         ''' <summary>
         ''' Получить вид генерации документов
         ''' </summary>
         ''' <returns></returns>
-        Public Function GetDocumentsGenerationType() As Boolean
-            Logger.WarnFormat("AssemblyController начали выполнение GetDocumentsGenerationType")
-            Logger.WarnFormat("AssemblyController закончили выполнение GetDocumentsGenerationType")
-            Return Settings.Instance.ASomeContactInPackage
-        End Function
 
         Public Sub GenerateAssemblyDocuments(printMembersJson As String, Optional eEfrsbSetting As Boolean = False)
             Dim documentType = Guid.Empty
@@ -326,58 +314,6 @@ Namespace CreditorClaims
             Return Files.Count.ToString
         End Function
 
-        Public Sub PrintEnvelopes(membersChoosed As String)
-            ' A JSON "null" gives Nothing here, and GroupBy then throws. An empty array leads to
-            ' an empty preview.
-            Dim printMembersList As PrintMemberInfo() = JsonConvert.DeserializeObject(Of PrintMemberInfo())(membersChoosed)
-
-            Dim printMembersGroupByStatus = printMembersList.GroupBy(Function(item) item.PrintStatusCode)
-
-            ' print envelope
-            If printMembersGroupByStatus IsNot Nothing Then
-                ' ShortNameKA and ShortNameUF both print the debtor's short name, and any other
-                ' setting prints the full name. IIf evaluates both names before choosing.
-                Dim envelopeFrom As String = IIf(Settings.Instance.EnvelopeFrom = Settings.EnvelopeFromEnum.ShortNameKA OrElse Settings.Instance.EnvelopeFrom = Settings.EnvelopeFromEnum.ShortNameUF, AMAState.DebtorShortName, AMAState.DebtorName).ToString
-
-                Dim envelopesData = New List(Of GALRIRIX.PrintEnvelope.Data)
-
-                ' Group keys are compared as exact, case-sensitive strings. Any status other than
-                ' the two below is treated as a contact and looked up by MemberId.
-                For Each status In printMembersGroupByStatus
-                    Select Case status.Key
-                        Case "представитель"
-                            For Each representativeId In status.[Select](Function(c) c.RepresentativeId)
-                                ' Representatives no longer found in the database are skipped
-                                ' silently. Contacts below are handled the same way.
-                                Dim repstrow = BO.AssemblyRepresentativeBO.GetByID(representativeId).AssemblyRepresentative.FirstOrDefault
-                                If repstrow IsNot Nothing Then
-                                    envelopesData.Add(EnvelopeBuilder.CreateFromRepresentative(WorkspaceState.CurrentManagerId, AMAState.ProcedureID,
-                                         envelopeFrom, repstrow, AddressKind.DefaultAddress, AMAState.DebtorID))
-                                End If
-                            Next
-                        Case "Комитет кредиторов"
-                            ' Committee members are printed from the name and address in the JSON.
-                            ' No database lookup is made, so the address is whatever the caller
-                            ' sent.
-                            For Each auditMember In status
-                                envelopesData.Add(EnvelopeBuilder.CreateFromRawAddress(WorkspaceState.CurrentManagerId, AMAState.ProcedureID,
-                                         envelopeFrom, auditMember.FullName, auditMember.Address, AddressKind.DefaultAddress, AMAState.DebtorID))
-                            Next
-                        Case Else
-                            For Each contactId In status.[Select](Function(c) c.MemberId)
-                                Dim contact = BO.ContactBO.GetById(contactId, Nothing).Contact.FirstOrDefault
-                                If contact IsNot Nothing Then
-                                    envelopesData.Add(EnvelopeBuilder.CreateFromContact(WorkspaceState.CurrentManagerId, AMAState.ProcedureID,
-                                             envelopeFrom, contact, AddressKind.DefaultAddress, AMAState.DebtorID))
-                                End If
-                            Next
-                    End Select
-                Next
-
-                ' print
-                GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.ShowPrintPreview(AMAState.MainForm, envelopesData.ToArray)
-            End If
-        End Sub
         Public Function EditEfrsbMessage() As DataAboutMessageEfrsbModel
 
             Dim CurrentAssemblyAdapter As AssemblyAdapter = CurrentState.AssemblySourceCache
@@ -423,27 +359,11 @@ Namespace CreditorClaims
 
             Return Nothing
         End Function
-        Public Sub SaveEfrsbDemands()
-            EfrsbDemandController.UpdateAll(CurrentState.AssemblySourceCache.CacheEfrsbDemandDS, OBVEVO.Data.DB.g_Connection, Nothing)
-        End Sub
 
-        Public Function GetEfrsbDemandRow() As EfrsbDemandDS.EfrsbDemandRow
-            Return CurrentState.AssemblySourceCache.GetEfrsbDemandRow
-        End Function
 
         ''' <summary>
         ''' Получение ссылки на сообщение 
         ''' </summary>
-        Public Function GetEfrsbDataLinkText() As String
-            Dim demandRow = GetEfrsbDemandRow()
-            ' Before any message row has been saved, the link text is built from the assembly row
-            ' itself.
-            If demandRow Is Nothing Then
-                Return DataAboutMessageEfrsbController.GetAssemblyEfrsbDataLinkText(CurrentState.AssemblySourceCache.GetAssemblyRow, False)
-            Else
-                Return DataAboutMessageEfrsbController.GetEfrsbDataLinkText(demandRow)
-            End If
-        End Function
 
 
         Private Shared Sub ShowEfrsbRequirementNotice(tAssemblyType As BO.AssemblyType, Optional troller As IWin32Window = Nothing)
@@ -522,13 +442,7 @@ Namespace CreditorClaims
 
         End Function
 
-        Public Sub SaveResultEfrsbDemands()
-            EfrsbDemandController.UpdateAll(CurrentState.AssemblySourceCache.CacheResultEfrsbDemandDS, OBVEVO.Data.DB.g_Connection, Nothing)
-        End Sub
 
-        Public Function GetResultEfrsbDemandRow() As EfrsbDemandDS.EfrsbDemandRow
-            Return CurrentState.AssemblySourceCache.GetResultEfrsbDemandRow
-        End Function
 
     End Class
 End Namespace

@@ -102,7 +102,7 @@ Namespace App.Hashing
         ''' </summary>
         Public Overrides Property Controller As IController
             Get
-                Return CreditorClaims.AssemblyController.AssemblyControllerInstance
+                Return ManagerProcedureForms.AssemblyController.AssemblyControllerInstance
             End Get
 
             Set(value As IController)
@@ -116,9 +116,9 @@ Namespace App.Hashing
         ''' This cast always succeeds because the Controller getter returns the AssemblyController
         ''' instance regardless of what was assigned.
         ''' </summary>
-        Private ReadOnly Property AssemblyController As CreditorClaims.AssemblyController
+        Private ReadOnly Property AssemblyController As ManagerProcedureForms.AssemblyController
             Get
-                Return DirectCast(Me.Controller, CreditorClaims.AssemblyController)
+                Return DirectCast(Me.Controller, ManagerProcedureForms.AssemblyController)
             End Get
         End Property
 
@@ -1077,7 +1077,7 @@ Namespace App.Hashing
         Public Function GetShowInManagerReportValue(Values As String) As Boolean Implements IAssembly.GetShowInManagerReportValue
             Dim ProcId As Guid = Guid.Empty
             If Guid.TryParse(Values, ProcId) Then
-                Return CreditorClaims.AssemblyController.AssemblyControllerInstance.GetShowInManagerReport(ProcId)
+                Return ManagerProcedureForms.AssemblyController.AssemblyControllerInstance.GetShowInManagerReport(ProcId)
             Else
                 Return False
             End If
@@ -1089,7 +1089,7 @@ Namespace App.Hashing
             Dim ProcId As Guid = Guid.Empty
             ' A value that is not a Guid is silently ignored, and nothing is saved.
             If Guid.TryParse(Values, ProcId) Then
-                CreditorClaims.AssemblyController.AssemblyControllerInstance.SetShowInManagerReport(Value, ProcId)
+                ManagerProcedureForms.AssemblyController.AssemblyControllerInstance.SetShowInManagerReport(Value, ProcId)
             End If
 
         End Sub
@@ -1098,7 +1098,7 @@ Namespace App.Hashing
             Dim ProcId As Guid = Guid.Empty
             ' Only MeetingId is parsed; Values is passed through as text.
             If Guid.TryParse(MeetingId, ProcId) Then
-                CreditorClaims.AssemblyController.AssemblyControllerInstance.ShowReportWarning(Values, ProcId)
+                ManagerProcedureForms.AssemblyController.AssemblyControllerInstance.ShowReportWarning(Values, ProcId)
             End If
         End Sub
 
