@@ -11,7 +11,7 @@ Imports OBVEVO.WebForms.Interfaces
 Imports System.ComponentModel
 Imports Newtonsoft.Json
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 Partial Public Class ManagerProcedureForm
     Inherits System.Windows.Forms.Form
     Implements OBVEVO.WebForms.Interfaces.IManagerProcedureForm, OBVEVO.WebForms.Interfaces.IManagerProcedurePropsExternal
@@ -94,36 +94,16 @@ Partial Public Class ManagerProcedureForm
     ''' <summary>
     ''' This recreates actions for all procedures, not only the one open in this form.
     ''' </summary>
-    Public Sub ReCreateActions() Implements OBVEVO.WebForms.Interfaces.IManagerProcedureForm.ReCreateActions
-        BO.ManagerProcedureBO.RecreateActionForAllProcedures()
-    End Sub
 
     ''' <summary>
     ''' Dialogs opened for the pages use this form as their owner.
     ''' </summary>
-    Public Function GetFormAsOwner() As IWin32Window Implements OBVEVO.WebForms.Interfaces.IManagerProcedureForm.GetFormAsOwner
-        Return Me
-    End Function
 
     ''' <summary>
     ''' Only the subsidiary field is refreshed from the database, so other unsaved edits in
     ''' _managerProcedureData are kept. A null in the database is mirrored as null, and if no row is
     ''' found nothing changes.
     ''' </summary>
-    Private Sub LoadSubsidiary()
-
-        Dim manProcDs As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(_manProcId)
-        If manProcDs.ManagerProcedure.Count > 0 Then
-            Dim manProcDb As ManagerProcedureDS.ManagerProcedureRow
-            manProcDb = manProcDs.ManagerProcedure(0)
-            If Not manProcDb.IssubsidiaryNull Then
-                _managerProcedureData.ManagerProcedure(0).subsidiary = manProcDb.subsidiary
-            Else
-                _managerProcedureData.ManagerProcedure(0).SetsubsidiaryNull()
-            End If
-        End If
-
-    End Sub
 
     Private Sub ShowDeclarationDate() Handles Me.Closed
 
@@ -134,46 +114,6 @@ Partial Public Class ManagerProcedureForm
 
     End Sub
 
-    Private Sub ChangeProjectGroup(sender As Object, e As EventArgs) Handles btnChangerProcedureProjectGroup.Click
-
-#If Not DEBUG Then
-        Try
-#End If
-        ' The leader-access check applies only in the enterprise edition.
-        If Common.g_IsEnterprise Then
-            If Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonLeader.Update) Then
-                Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughLeaderAccessLevel())
-                Exit Sub
-            End If
-        End If
-#If Not DEBUG Then
-        Catch ex As Exception
-            _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
-        End Try
-#End If
-
-        Dim level As Integer = 5
-        Dim controller As New GARTARO.Data.CS.UserPermission.UserPermissionController(DB.g_Connection)
-        Dim rrgp As List(Of GARTARO.Domain.ProjectGroup) = CType(controller.GetAvailableProjectGroup(WorkspaceState.CurrentUser, level), List(Of GARTARO.Domain.ProjectGroup))
-        Dim procedureInfo As String = String.Format("{0}, {1}", _managerProcedureData.ManagerProcedure(0).d_name, _managerProcedureData.ManagerProcedure(0).p_shortname)
-        Using fcmpg As GARTARO.Data.CS.UserPermission.Forms.FormChangeManagerProcedureProjectGroup = New GARTARO.Data.CS.UserPermission.Forms.FormChangeManagerProcedureProjectGroup(WorkspaceState.CurrentUser, rrgp, _projectGroup.Title, procedureInfo)
-            If fcmpg.ShowDialog() = DialogResult.OK Then
-                Dim newProjectGroup As GARTARO.Domain.ProjectGroup = fcmpg.NewProjectGroup
-                ' The label and the in-memory project_group_id change only after
-                ' SetProjectGroupForManProcId returns. If it throws, the form keeps showing the
-                ' old group.
-                Try
-                    controller.SetProjectGroupForManProcId(_managerProcedureData.ManagerProcedure(0).manproc_id, newProjectGroup)
-                    lblProjectGroupTitle.Text = newProjectGroup.Title
-                    _managerProcedureData.ManagerProcedure(0).project_group_id = newProjectGroup.Id
-                    CType(OBVEVO.UIBase.AMABaseController.Instance, StatisticsController).DoSendStatisticToDatamart(CType(58, Interop.Datamart.DMStatisticSections), Nothing)
-                Catch ex As Exception
-                    MessageBox.Show(String.Format("Не удалось перенести процедуру в рабочую группу ""{0}""", newProjectGroup.Title))
-                End Try
-            End If
-
-        End Using
-    End Sub
 
     Private Sub DrawTab(sender As Object, e As System.Windows.Forms.DrawItemEventArgs) Handles tabProps.DrawItem
         Dim gr As System.Drawing.Graphics = e.Graphics
@@ -207,52 +147,6 @@ Partial Public Class ManagerProcedureForm
 
     End Sub
 
-    Private Sub InitializeBrowsers()
-
-        ProcedureBO.GetById(_managerProcedureRow.procedure_id, Nothing)
-        Dim manDS As ManagerDS = ManagerBO.GetById(_managerId)
-        Dim deptorDS As DeptorDS = DeptorBO.GetById(_deptorId)
-
-        ' This assumes the procedure, manager and debtor lookups each return at least one row.
-        ' Otherwise indexing (0) throws.
-        Dim manProcDB As ManagerProcedureDS.ManagerProcedureRow = _managerProcedureData.ManagerProcedure(0)
-        Dim managerDB As ManagerDS.ManagerRow = manDS.Manager(0)
-        Me._deptorRow = deptorDS.Deptor(0)
-
-        ' ObjectForScripting is set before Navigate so the page can reach its external object
-        ' while loading. All five browsers load the same page, and the external object decides
-        ' which tab it shows.
-        wbMainInfo.ObjectForScripting = New MainTabExternal(Me, manProcDB, Me._deptorRow, managerDB)
-        Me.NavigateMainInfo()
-
-        wbPublishInfo.ObjectForScripting = New PublishInfoTabExternal(Me, manProcDB, Me._deptorRow, managerDB)
-        Me.NavigatePublishInfo()
-
-        wbAdditionalInfo.ObjectForScripting = New AdditionalTab(Me, manProcDB, Me._deptorRow, managerDB)
-        Me.NavigateAdditionalInfo()
-
-        wbManProcTeam.ObjectForScripting = New ManProcTeamTabPage(Me, manProcDB, Me._deptorRow, managerDB)
-        Me.NavigateTeamTab()
-
-
-        wbAttacedFiles.ObjectForScripting = New AttachedFilesTab(Me, manProcDB, Me._deptorRow, managerDB)
-        Me.NavigateAttachedFiles()
-
-
-        ' Removing the handlers before adding them keeps repeated calls from attaching the handler
-        ' twice to the same document.
-        RemoveHandler wbMainInfo.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
-        RemoveHandler wbPublishInfo.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
-        RemoveHandler wbAdditionalInfo.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
-        RemoveHandler wbManProcTeam.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
-        RemoveHandler wbAttacedFiles.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
-
-        AddHandler wbMainInfo.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
-        AddHandler wbPublishInfo.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
-        AddHandler wbAdditionalInfo.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
-        AddHandler wbManProcTeam.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
-        AddHandler wbAttacedFiles.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
-    End Sub
     Private Sub OnContextMenuShowing(ByVal sender As Object, ByVal e As HtmlElementEventArgs)
         Dim htmlDoc As HtmlDocument = TryCast(sender, HtmlDocument)
         If htmlDoc IsNot Nothing Then
@@ -263,29 +157,10 @@ Partial Public Class ManagerProcedureForm
         End If
     End Sub
 
-    Private Sub NavigateMainInfo()
 
-        wbMainInfo.Navigate(PathHelper.ManagerProcedureProps)
 
-    End Sub
 
-    Private Sub NavigatePublishInfo()
-        wbPublishInfo.Navigate(PathHelper.ManagerProcedureProps)
-    End Sub
 
-    Private Sub NavigateAdditionalInfo()
-        wbAdditionalInfo.Navigate(PathHelper.ManagerProcedureProps)
-    End Sub
-
-    Private Sub NavigateAttachedFiles()
-
-        wbAttacedFiles.Navigate(PathHelper.ManagerProcedureProps)
-
-    End Sub
-
-    Private Sub NavigateTeamTab()
-        wbManProcTeam.Navigate(PathHelper.ManagerProcedureProps)
-    End Sub
 
     ''' <summary>
     ''' Cross-tab validation runs first, then each tab is read in its own Try. A failing tab keeps
@@ -329,90 +204,27 @@ Partial Public Class ManagerProcedureForm
     ''' short-circuit, so all three validate scripts run, letting each page show its own errors. The
     ''' team and attached-files tabs are not part of this check.
     ''' </summary>
-    Private Function ValidateAllTabs() As Boolean
-        Dim validMainInfo As Boolean = False
-        If wbMainInfo.IsHandleCreated Then
-            validMainInfo = CType(BrowserExtension.InvokeScript(wbMainInfo, "return window.validate();"), Boolean)
-        End If
-        Dim validPublishInfo As Boolean = False
-        If wbPublishInfo.IsHandleCreated Then
-            validPublishInfo = CType(BrowserExtension.InvokeScript(wbPublishInfo, "return window.validate();"), Boolean)
-        End If
-        Dim validAdditionalInfo As Boolean = False
-        If wbAdditionalInfo.IsHandleCreated Then
-            validAdditionalInfo = CType(BrowserExtension.InvokeScript(wbAdditionalInfo, "return window.validate();"), Boolean)
-        End If
-
-        Return validMainInfo And validPublishInfo And validAdditionalInfo
-    End Function
 
     ''' <summary>
     ''' This passes the current general tab content into the publish page's validateTab, so the
     ''' publish tab is checked against the general data as it is now. Nothing is sent until
     ''' _isAllTabsReady, and script or JSON errors are only logged.
     ''' </summary>
-    Private Sub ValidatePublishTab()
-        Try
-            If _isAllTabsReady Then
-                Dim jsonString As String = BrowserExtension.InvokeScript(wbMainInfo, "return window.getContentFromTab();")
-                Dim data As ManProcGeneralTab = JsonConvert.DeserializeObject(Of ManProcGeneralTab)(jsonString)
-                BrowserExtension.InvokeVoidScript(wbPublishInfo, "window.validateTab", JsonConvert.SerializeObject(data))
-            End If
-        Catch ex As Exception
-            _log.ErrorFormat("Ошибка при валидации вкладки 'Сведения о публикации': {0}", ex)
-        End Try
-    End Sub
 
     ''' <summary>
     ''' In the same way, the additional tab is checked against the current publish tab content.
     ''' </summary>
-    Private Sub ValidateAdditionalTab()
-        Try
-            If _isAllTabsReady Then
-                Dim jsonString As String = BrowserExtension.InvokeScript(wbPublishInfo, "return window.getContentFromTab();")
-                Dim data As ManProcPublishInfoTab = JsonConvert.DeserializeObject(Of ManProcPublishInfoTab)(jsonString)
-                BrowserExtension.InvokeVoidScript(wbAdditionalInfo, "window.validateTab", JsonConvert.SerializeObject(data))
-            End If
-        Catch ex As Exception
-            _log.ErrorFormat("Ошибка при валидации вкладки 'Дополнительно': {0}", ex)
-        End Try
-    End Sub
 
     ''' <summary>
     ''' Unknown tab names are ignored. The flag names do not match the tab names: "publish" sets
     ''' _isSubsidiaryLoaded and "manProcTeam" sets _additionalTabReady2.
     ''' </summary>
-    Public Sub SetTabReady(tabName As String) Implements IManagerProcedurePropsExternal.SetTabReady, OBVEVO.WebForms.Interfaces.IManagerProcedureForm.SetTabReady
-        Select Case tabName
-            Case "main"
-                _generalTabReady = True
-                Exit Select
-            Case "additional"
-                _additionalTabReady = True
-                Exit Select
-            Case "publish"
-                _isSubsidiaryLoaded = True
-                Exit Select
-            Case "manProcTeam"
-                _additionalTabReady2 = True
-                Exit Select
-        End Select
-    End Sub
 
 
     ''' <summary>
     ''' The page calls this and continues. The answer arrives later through
     ''' window.externalObj.success or fail, using the same CallbackId.
     ''' </summary>
-    Private Sub OpenModalBackgroundForm(formArgs As Model.BwFormArgs) Implements IManagerProcedureForm.OpenModalBackgroundForm
-
-        _backgroundWorker = New BackgroundWorker()
-        AddHandler _backgroundWorker.DoWork, AddressOf DoBackgroundWork
-        AddHandler _backgroundWorker.RunWorkerCompleted, AddressOf OnBackgroundWorkCompleted
-
-        _backgroundWorker.RunWorkerAsync(formArgs)
-
-    End Sub
 
     ''' <summary>
     ''' This runs on a worker thread, but the dialog is opened through Invoke so it is created and

@@ -30,7 +30,7 @@ Imports Newtonsoft.Json
 
 #End Region
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
     Partial Public Class ManagerProcedureForm
         Inherits System.Windows.Forms.Form
         Implements IManagerProcedurePropsExternal
@@ -153,90 +153,17 @@ Namespace CreditorClaims
             End If
         End Function
 
-        Private Sub ConfirmClose(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-            ' The unsaved-extension prompt is skipped when _procedureState is 3. Answering No sets
-            ' e.Cancel and keeps the form open.
-            If _procedureState <> 3 AndAlso ContinueDatesChanged Then
-                Dim nMessage = New StringBuilder()
-                nMessage.AppendLine("При закрытии окна внесённые данные о продлении процедуры не сохранятся.")
-                nMessage.AppendLine()
-                nMessage.Append("Вы уверены что хотите закрыть окно свойств процедуры?")
-                e.Cancel = Not Alert.YesNoWarning(Me, nMessage.ToString())
-            End If
-        End Sub
 
         ''' <summary>
         ''' Joins lastname, firstname and middlename with single spaces, skipping DBNull parts. For
         ''' example, "L", null, "M" gives "L M". An empty-string part is not skipped and still adds
         ''' its separator.
         ''' </summary>
-        Private Function GetFullName(ByVal row As DataRow) As String
-            Dim nExecuterFullName As String
-            Try
-                ' A null row gives String.Empty. Any exception is logged and gives Nothing, so
-                ' callers can see either.
-                If row Is Nothing Then
-                    Return String.Empty
-                End If
-
-                nExecuterFullName = String.Empty
-                If Not row.IsNull("lastname") Then
-                    nExecuterFullName &= CType(row("lastname"), String)
-                End If
-                If Not row.IsNull("firstname") Then
-                    If Not String.IsNullOrEmpty(nExecuterFullName) Then
-                        nExecuterFullName &= " "
-                    End If
-                    nExecuterFullName &= CType(row("firstname"), String)
-                End If
-                If Not row.IsNull("middlename") Then
-                    If Not String.IsNullOrEmpty(nExecuterFullName) Then
-                        nExecuterFullName &= " "
-                    End If
-                    nExecuterFullName &= CType(row("middlename"), String)
-                End If
-                Return nExecuterFullName
-            Catch ex As Exception
-                _log.ErrorFormat("Ошибка при получении полного имени")
-            End Try
-
-            Return Nothing
-        End Function
 
         ''' <summary>
         ''' Same joining rule as GetFullName over the m_lastname, m_firstname and m_middlename
         ''' columns. The typed row is cast to DataRow to test and read these columns by name.
         ''' </summary>
-        Private Function GetArbitrationManagerName(ByVal row As ManagerProcedureDS.ManagerProcedureRow) As String
-            Dim nManagerFullName As String
-            Try
-                If row Is Nothing Then
-                    Return String.Empty
-                End If
-
-                nManagerFullName = String.Empty
-                If Not CType(row, DataRow).IsNull("m_lastname") Then
-                    nManagerFullName &= CType(CType(row, DataRow)("m_lastname"), String)
-                End If
-                If Not CType(row, DataRow).IsNull("m_firstname") Then
-                    If Not String.IsNullOrEmpty(nManagerFullName) Then
-                        nManagerFullName &= " "
-                    End If
-                    nManagerFullName &= CType(CType(row, DataRow)("m_firstname"), String)
-                End If
-                If Not CType(row, DataRow).IsNull("m_middlename") Then
-                    If Not String.IsNullOrEmpty(nManagerFullName) Then
-                        nManagerFullName &= " "
-                    End If
-                    nManagerFullName &= CType(CType(row, DataRow)("m_middlename"), String)
-                End If
-                Return nManagerFullName
-            Catch ex As Exception
-                _log.ErrorFormat("Ошибка при получении полного имени арбитражного управляющего")
-            End Try
-
-            Return Nothing
-        End Function
 
         Private Sub OpenInstructionLink(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkAboutEnterprise.LinkClicked
             Process.Start(InstructionUrlHelper.GetUrl(InstructionUrlIds.AboutEnterprise))
@@ -249,74 +176,6 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Runs when oldPacketRequest is clicked.
         ''' </summary>
-        Private Sub OnFormLoad(ByVal sender As Object, ByVal e As EventArgs) Handles oldPacketRequest.Click
-            Try
-                ' The access check applies only in enterprise mode. If the check itself throws,
-                ' the error is logged and the handler carries on.
-                If OBVEVO.Common.Common.g_IsEnterprise AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, agc.CommonEmployer.Create) Then
-                    Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
-                    Return
-                End If
-            Catch ex As Exception
-                _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
-            End Try
-
-            Try
-                ' Return leaves the whole handler. If the tabs are not ready, no save, statistics
-                ' or packet form follow.
-                If Not _isAllTabsReady Then
-                    Return
-                End If
-
-                ' The general tab is read back from the page script as JSON and replaces
-                ' _generalTab. EditProcedureContinueDate later reads CourtMeetingDate from this
-                ' copy.
-                Dim nContent = CStr(BrowserExtension.InvokeScript(wbMainInfo, "return window.getContentFromTab();"))
-                _generalTab = JsonConvert.DeserializeObject(Of ManProcGeneralTab)(nContent)
-                Dim nCaseNumber = _generalTab.CourtCaseNumber
-                Dim nFoundationDate = _generalTab.BeginFoundation.DocDate
-                Dim nDeclarationDate = _generalTab.DeclarationDate
-                ' A missing declaration date must be entered before continuing. On OK it goes to
-                ' the tab model, the row, the database and back to the page, in that order. On
-                ' Cancel the handler continues without it.
-                If String.IsNullOrEmpty(nDeclarationDate) Then
-                    Dim nDialog = New DeclarationDateDialog(nCaseNumber, nFoundationDate, nDeclarationDate, True)
-                    If nDialog.ShowDialog(Me) = DialogResult.OK Then
-                        Try
-                            _generalTab.DeclarationDate = nDialog.txtDate.Text
-                            DBCommon.SetDbValue(_managerProcedureData.ManagerProcedure(0), "declaration_date", nDialog.txtDate.Text, DBCommon.DBTypeEnum.DateTime)
-                            BO.ManagerProcedureBO.Update(_managerProcedureData, Nothing)
-                            BrowserExtension.InvokeVoidScript(wbMainInfo, "window.setContentForTab", JsonConvert.SerializeObject(_generalTab))
-                        Catch ex As Exception
-                            _log.ErrorFormat("Ошибка при установке даты приёма заявления о банкротстве")
-                        End Try
-                    End If
-                End If
-            Catch ex As Exception
-                _log.ErrorFormat("Ошибка при получении данных с вкладки 'Общая информация'")
-            End Try
-
-            ' Saving happens only when the form validates and ShouldOpenMeasures is set.
-            If IsFormValidated() AndAlso ShouldOpenMeasures Then
-                SaveClick(Me, Nothing)
-            End If
-
-            Dim nController = CType(AMABaseController.Instance, MainController)
-            ' Statistics are sent on every pass that reaches here, whether or not the packet form
-            ' is later shown.
-            nController.DoSendStatisticToDatamart(DMStatisticSections.ManagerProcedurePacketRequest, Nothing)
-            If HasExtendedStatistics Then
-                nController.DoSendStatisticToDatamart(DMStatisticSections.ManagerProcedurePacketRequestExtended, Nothing)
-            End If
-
-            ' AndAlso short-circuits, so the packet form is only built and shown for a procedure
-            ' of an individual. OK records LastAction and calls Close, which runs ConfirmClose and
-            ' can still be cancelled there.
-            If DBCommon.ProcedureForPhysical(_procedureId) AndAlso New PacketRequestForm(_manProcId, _managerId, _deptorId, _procedureId, PartyKind.Debtor, Nothing).ShowDialog(Me) = DialogResult.OK Then
-                LastAction = ProcedureChange.PacketRequest
-                Close()
-            End If
-        End Sub
 
         Private Sub ManagerProcedureForm_Closed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Closed
             ' Handlers are detached once the form has closed.
@@ -368,14 +227,7 @@ Namespace CreditorClaims
         ''' absent one leaves the value unchanged.
         ''' </summary>
         Public Class FormSettingFlagsState
-            Public Property FormSettingFlags As ProcedureOpenFlags
 
-            Public ReadOnly Property IsEmptySettingFlags As Boolean
-                Get
-                    ' True only when no flag bit is set.
-                    Return FormSettingFlags = ProcedureOpenFlags.None
-                End Get
-            End Property
 
             Public Sub AddSettingFlag(ByVal flag As ProcedureOpenFlags)
                 FormSettingFlags = FormSettingFlags Or flag

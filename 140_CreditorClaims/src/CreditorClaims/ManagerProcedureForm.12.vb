@@ -13,7 +13,7 @@ Imports GARTARO.Data.CS.Managers.Insurance.Forms
 Imports GARTARO.Data.CS.Managers.Insurance.Models
 Imports Newtonsoft.Json
 #End Region
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 Partial Class ManagerProcedureForm
     Inherits Form
     Implements IManagerProcedurePropsExternal

@@ -4,7 +4,7 @@ Option Strict On
 
 Imports OBVEVO.ManagerProcedureSerialization
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 Partial Public Class ManagerProcedureForm
     Inherits System.Windows.Forms.Form
 
@@ -14,15 +14,11 @@ Partial Public Class ManagerProcedureForm
     ''' Guid.Empty marks an id that has not been assigned yet; the same holds for the ids below and
     ''' for _currentId.
     ''' </summary>
-    Private _managerId As Guid = Guid.Empty
     Private _procedureId As Guid = Guid.Empty
-    Private _deptorId As Guid = Guid.Empty
-    Private _manProcId As Guid = Guid.Empty
     ''' <summary>
     ''' This starts empty and holds procedure ids. A List allows the same id to be added more than
     ''' once.
     ''' </summary>
-    Private _movedProcedureIds As New List(Of Guid)()
     Private _attachmentPaths As String() = {"Общие", "Корреспонденция", "Договоры", "Приказы", "Исковые заявления", "Торги", "Собрания кредиторов", "Комитет кредиторов", "Собрания работников", "Отчеты", "Инвентаризация"}
     Private ContinuationChanged As Boolean = False
     Private ContinueDatesChanged As Boolean = False
@@ -30,8 +26,6 @@ Partial Public Class ManagerProcedureForm
     Private SkipIoStatistics As Boolean = False
     Private _currentId As Guid = Guid.Empty
     Private _currentTabIndex As Integer = 0
-    Private _teamDataSet As New OBVEVO.Data.ManagerProcedureTeamDS()
-    Private _userProcedureDataSet As New OBVEVO.Data.UserProcedureDS()
     Private _appeals As New List(Of OBVEVO.Domain.Procedures.AppealItem)()
     Private _measures As New List(Of OBVEVO.Domain.Procedures.MeasureInfo)()
     Private _subsidiaries As New List(Of OBVEVO.Domain.Procedures.SubsidiaryInfo)()
@@ -41,7 +35,6 @@ Partial Public Class ManagerProcedureForm
     ''' This is a second binding source, distinct from MeasureBindings, and the two are not
     ''' interchangeable.
     ''' </summary>
-    Private _measuresBindingSource As New BindingSource()
     Private _allowsAppeals As Boolean = False
     Private HasExtendedStatistics As Boolean = False
     Private UseBrowserHistoryEditor As Boolean = False
@@ -55,13 +48,9 @@ Partial Public Class ManagerProcedureForm
     ''' This is a separate field from CanMove above. It starts as True while CanMove starts as
     ''' False, so check which of the two a change should touch.
     ''' </summary>
-    Private _canMove As Boolean = True
     Private _generalTab As New ManProcGeneralTab()
-    Private _publishInfoTab2 As New ManProcPublishInfoTab()
-    Private _additionalTab As New ManProcAdditionalTab()
     Private _teamTab2 As New ManProcTeamTab()
     Private _generalTabReady As Boolean = False
-    Private _additionalTabReady As Boolean = False
     Private _isSubsidiaryLoaded As Boolean = False
     Private _additionalTabReady2 As Boolean = False
     Private ViewState As New FormSettingFlagsState()
@@ -87,20 +76,6 @@ Partial Public Class ManagerProcedureForm
     ''' Инициализация объекта формы
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub New()
-        InitializeComponent()
-
-        ' Clearing the image list first makes the next assignment a real change, because the
-        ' setter ignores an instance it already holds. That way the toolbar buttons re-read their
-        ' images from ilsCommands.
-        ctlToolBar.ImageList = Nothing
-        ctlToolBar.ImageList = ilsCommands
-
-        ' This reports the caption that InitializeComponent set, so a title changed after
-        ' construction is not reported. The view is counted once per form instance, even if the
-        ' form is never shown.
-        OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(Me.Text)
-    End Sub
 
 #Region "Поля"
 

@@ -18,7 +18,7 @@ Imports System.Guid
 Imports System.IO
 #End Region
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 Partial Public Class ManagerProcedureForm
     Inherits System.Windows.Forms.Form
 
@@ -382,12 +382,6 @@ Partial Public Class ManagerProcedureForm
         Alert.Warning(Me, message)
     End Sub
 
-    Private Sub ShowWarning(message As String)
-
-        Alert.Warning(Me, message)
-
-
-    End Sub
 
 
     ''' <summary>

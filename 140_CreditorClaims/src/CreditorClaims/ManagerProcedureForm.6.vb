@@ -8,7 +8,7 @@ Imports OBVEVO.ManagerProcedureSerialization
 Imports OBVEVO.UIBase
 Imports OBVEVO.WebForms.Interfaces
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 
 Partial Public Class ManagerProcedureForm
     Inherits System.Windows.Forms.Form
@@ -165,24 +165,6 @@ Partial Public Class ManagerProcedureForm
         Return ueInfoText
     End Function
 
-    Private Sub NotifyFirstMeeting(ueInfoText As ManagerProcedureDS.ManagerProcedureRow)
-        Try
-            ' Only claims-registration cases that have a publication date trigger the
-            ' first-meeting check.
-            If Not ueInfoText.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) _
-                OrElse ueInfoText.Ispublication_dateNull Then
-                Return
-            End If
-
-            ' The check uses its own connection, opened from config.
-            Dim con As IDbConnection = DB.GetConnectionByConfig()
-            DB.OpenDbConnection(con)
-            MessageBO.CheckFirstMeetingForRi(ueInfoText, _deptorRow, WorkspaceState.CurrentUser.Id, con)
-            con.Close()
-        Catch ex As Exception
-            _log.Error("Произошла ошибка при обновлении уведомления о собрании", ex)
-        End Try
-    End Sub
 
     ''' <summary>
     ''' If the source case has no accounts, or _procedureState is 1, the three standard accounts are

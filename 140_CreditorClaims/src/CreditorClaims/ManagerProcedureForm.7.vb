@@ -11,7 +11,7 @@ Imports OBVEVO.SharpUtils.Actions
 Imports OBVEVO.WebForms.Browsers
 Imports OBVEVO.WebForms.Interfaces
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 Partial Public Class ManagerProcedureForm
     Inherits Form
     Implements IManagerProcedurePropsExternal

@@ -3,7 +3,7 @@ Imports GARTARO.UserPermission
 Imports OBVEVO.Common
 Imports OBVEVO.WebForms.Interfaces
 
-Namespace CreditorClaims
+Namespace ManagerProcedureForms
 Partial Public Class ManagerProcedureForm
     Inherits System.Windows.Forms.Form
 
@@ -39,46 +39,6 @@ Partial Public Class ManagerProcedureForm
         End If
     End Sub
 
-    Private Sub AddAppeal()
-
-        '==Проверка наличия прав для создания дочернего функционального элемента
-        Try
-            If Common.g_IsEnterprise AndAlso
-                Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, Me._projectGroup, CommonEmployer.Create) Then
-
-                Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
-                Exit Sub
-            End If
-
-        Catch ex As Exception
-            _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
-            Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
-            Exit Sub
-        End Try
-        '==/Проверка наличия прав для создания дочернего функционального элемента
-
-        Dim letterNotify As Boolean = False
-        ' Any one of these three flags selects the arbitration dialog, and otherwise the plain
-        ' appeal editor is used.
-        If CanMove OrElse IsReadOnlyMode OrElse UseBrowserHistoryEditor Then
-
-            Dim frmArbitration As New ArbitrationAppealForm(letterNotify, Nothing)
-            If frmArbitration.ShowDialog(Me) = DialogResult.OK Then
-                _appeals.Add(frmArbitration.Appeal)
-                ' The dialog is closed only after its result has been read.
-                frmArbitration.Close()
-                RefreshAppealsList()
-            End If
-        Else
-            Dim Form As New AppealEditForm(letterNotify, Nothing)
-            If Form.ShowDialog(Me) = DialogResult.OK Then
-                _appeals.Add(Form.CurrentAppeal)
-                Form.Close()
-                RefreshAppealsList()
-            End If
-        End If
-
-    End Sub
 
     '''<summary>
     '''Редактировать 
@@ -551,10 +511,6 @@ Partial Public Class ManagerProcedureForm
 
 #End Region
 
-    Public Sub OpenKadArbitr(Sum As String) Implements IManagerProcedurePropsExternal.OpenKadArbitr, IManagerProcedureForm.OpenKadArbitr
-        ' Sum is passed through unchanged.
-        OBVEVO.Interop.Arbitr.OpenPageOfActOnArbitr(Sum)
-    End Sub
 
 End Class
 

@@ -39,7 +39,7 @@ Public Class UCProcedureProps
             Dim currentProcId = ctrl.AMAState.ManProcId
             If procId <> Guid.Empty Then
                 Dim manProcRow = BO.ManagerProcedureBO.GetByManProcId(procId).ManagerProcedure(0)
-                Dim dlg As New CreditorClaims.ManagerProcedureForm(manProcRow.manager_id, manProcRow.procedure_id, manProcRow.deptor_id)
+                Dim dlg As New ManagerProcedureForms.ManagerProcedureForm(manProcRow.manager_id, manProcRow.procedure_id, manProcRow.deptor_id)
                 ' DeptorChanged and ProcedureDelete are handled as changes even when the dialog
                 ' did not return OK.
                 If dlg.ShowDialog(ctrl.AMAState.MainForm) = System.Windows.Forms.DialogResult.OK OrElse dlg.LastAction = CreditorClaims.ProcedureChange.DeptorChanged _
