@@ -64,7 +64,7 @@ Namespace CreditorClaims
 					' happens.
 					Dim editResult = EditExposureSettings(workspace, exposureData, itemForBidding)
 					If editResult IsNot Nothing Then
-						Dim baseBiddingController = CType(OBVEVO.UIBase.AMABaseController.Instance, StatisticsController)
+						Dim baseBiddingController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
 						' The statistics sections for the chosen recipients are sent before
 						' dm_Submit. The sending order is ToAll, then ToPro, then Submit.
 						If Not editResult.Recepients.Empty() Then

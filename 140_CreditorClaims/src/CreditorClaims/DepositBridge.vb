@@ -43,7 +43,7 @@ Public Class DepositBridge
 
         ' Statistics are sent before the confirmation prompt, so the call is counted even when the
         ' user declines.
-        CType(CObj(OBVEVO.UIBase.AMABaseController.Instance), StatisticsController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.СontrollerPreparationOfBankruptcyDocuments_DKQ, Nothing)
+        CType(CObj(OBVEVO.UIBase.AMABaseController.Instance), MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.СontrollerPreparationOfBankruptcyDocuments_DKQ, Nothing)
 
         Dim model = Json.JsonConvert.DeserializeObject(Of ProcedureWithDeposit)(linqList)
         Dim selectedList = model.procedureList.Where(Function(x) x.IsSelected = True).ToList()

@@ -545,8 +545,8 @@ Namespace CreditorClaims
 
         Public Sub SendDatamartStatistic(Sum As DMStatisticSections) Implements IFedresursMessagePrepareBridge.SendDatamartStatistic
             ' This call is outside any Try, so an InvalidCastException from DirectCast reaches the
-            ' caller. That happens when the controller instance is not a StatisticsController.
-            DirectCast(AMABaseController.Instance, StatisticsController).DoSendStatisticToDatamart(Sum, Nothing)
+            ' caller. That happens when the controller instance is not a MainController.
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Sum, Nothing)
         End Sub
     End Class
 

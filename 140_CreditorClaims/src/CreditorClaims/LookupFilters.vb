@@ -117,13 +117,13 @@ Public Class ContactFilterBase
     ''' </summary>
     Protected Sub LoadContext()
 
-        If TypeOf OBVEVO.UIBase.AMABaseController.Instance Is StatisticsController Then
-            ManProcId = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, StatisticsController).AMAState.ManProcId
+        If TypeOf OBVEVO.UIBase.AMABaseController.Instance Is MainController Then
+            ManProcId = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId
             ' Read from the shared WorkspaceState, not from the controller's AMAState like the
             ' other three ids.
             ManagerID = WorkspaceState.CurrentManagerId
-            DeptorID = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, StatisticsController).AMAState.DebtorID
-            ProcedureID = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, StatisticsController).AMAState.ProcedureID
+            DeptorID = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.DebtorID
+            ProcedureID = DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ProcedureID
         End If
 
     End Sub

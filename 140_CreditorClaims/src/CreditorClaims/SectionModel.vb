@@ -36,8 +36,8 @@ Public Class SectionModel
 
         Get
 
-            ' Throws InvalidCastException when the controller is not a StatisticsController.
-            Return CType(AMABaseController.Instance, StatisticsController).AMAState
+            ' Throws InvalidCastException when the controller is not a MainController.
+            Return CType(AMABaseController.Instance, MainController).AMAState
 
         End Get
 

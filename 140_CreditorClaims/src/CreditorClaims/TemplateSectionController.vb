@@ -7,7 +7,7 @@ Namespace CreditorClaims
 ''' controller each time.
 ''' </summary>
 Public Class TemplateSectionController
-  Inherits StatisticsController
+  Inherits MainController
 
   Public Shadows ReadOnly Property AMAState() As TemplateState2
     Get

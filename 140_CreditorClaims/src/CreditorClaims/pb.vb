@@ -43,12 +43,12 @@ Public Class NavigationTask
     End Sub
 
     ''' <summary>
-    ''' AMABaseController.Instance must be a StatisticsController, or CType throws
+    ''' AMABaseController.Instance must be a MainController, or CType throws
     ''' InvalidCastException.
     ''' </summary>
     Protected ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, StatisticsController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
@@ -199,7 +199,7 @@ Public Class NavigationMenuItem
 
     Protected ReadOnly Property AMAState() As WorkspaceState
         Get
-            Return CType(AMABaseController.Instance, StatisticsController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
