@@ -39,7 +39,7 @@ Partial Public Class ManagerProcedureForm
     ''' WithEvents lets methods attach to these controls with Handles clauses. Assigning a new
     ''' instance to the field moves those handlers to it.
     ''' </summary>
-    Friend WithEvents listRepr As ListRepresentationControl
+    Friend WithEvents listRepr As RepresentativeListView2
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents btnCancel As StandardImageButton
     Friend WithEvents btnOk As StandardImageButton

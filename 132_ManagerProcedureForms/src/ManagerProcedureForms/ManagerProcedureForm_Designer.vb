@@ -21,7 +21,7 @@ Partial Class ManagerProcedureForm
         Me.tipValidation = New System.Windows.Forms.ToolTip(Me._components)
         Me.tabOther = New System.Windows.Forms.TabPage
         Me.wbAdditionalInfo = New System.Windows.Forms.WebBrowser()
-        Me.listRepr = New ListRepresentationControl
+        Me.listRepr = New RepresentativeListView2
         Me.tabPropsRep = New System.Windows.Forms.TabPage
         Me.tabMemo = New System.Windows.Forms.TabPage
         Me.tlpTabMemo = New System.Windows.Forms.TableLayoutPanel

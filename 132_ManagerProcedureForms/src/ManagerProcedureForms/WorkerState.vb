@@ -25,12 +25,12 @@ Public Class WorkerState
 #Region " Public Properties "
 
     ''' <summary>
-    ''' The view must be a WorkerListControl. Otherwise this cast, and therefore both setters below,
+    ''' The view must be a WorkerListForm. Otherwise this cast, and therefore both setters below,
     ''' throw.
     ''' </summary>
-    Public ReadOnly Property ParentControl() As Global.WorkerForms.WorkerListControl
+    Public ReadOnly Property ParentControl() As Global.Dismissal.WorkerListForm
         Get
-            Return CType(View, Global.WorkerForms.WorkerListControl)
+            Return CType(View, Global.Dismissal.WorkerListForm)
         End Get
     End Property
 
