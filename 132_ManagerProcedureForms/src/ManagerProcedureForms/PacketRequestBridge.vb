@@ -1084,7 +1084,7 @@ Public Class PacketRequestBridge
     Public Function GetIsEmptyHeader(documentId As Guid) As Boolean Implements IPacketRequestBridge.GetIsEmptyHeader
         Return Global.Assembly.Views.HeaderDataProvider.IsSpecialHeaderDocument(documentId)
     End Function
-    Public Function OpenPacketRequestKindForm(Optional kind As PacketRequestKind = PacketRequestKind.Union) As PacketRequestKind Implements IPacketRequestBridge.OpenPacketRequestKindForm
+    Public Function OpenPacketRequestKindForm(Optional kind As PacketRequestKind = PacketRequestKind.KO) As PacketRequestKind Implements IPacketRequestBridge.OpenPacketRequestKindForm
 
         SendStatisticToDatamart(DMStatisticSections.OpenPacketRequestKindForm)
         Using ofrm As New GARTARO.PacketRequest.Forms.PacketRequestKindForm(PathHelper.FormsPath)
@@ -1120,7 +1120,7 @@ Public Class PacketRequestBridge
     ''' </summary>
     Public Function BuildNewPacketRequestExternal(kind As PacketRequestKind) As IPacketRequestExternal Implements IPacketRequestBridge.BuildNewPacketRequestExternal
         Select Case kind
-            Case PacketRequestKind.Union
+            Case PacketRequestKind.KO
                 Return PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, Me, Nothing, False)
             Case PacketRequestKind.Bank
                 Return PacketRequestFactory.ExternalFactory.BuildBankPacketRequestExternal(DB.g_Connection, Me, Nothing, False)

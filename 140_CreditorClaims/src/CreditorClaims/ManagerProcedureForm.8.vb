@@ -149,7 +149,7 @@ Namespace ManagerProcedureForms
                 Dim rp As New PacketRequestBridge(_managerId, _deptorId, _manProcId, _procedureId, Me)
                 Dim exp As GARTARO.PacketRequest.Forms.UnionPacketRequestExternal = GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, rp, Nothing, False)
                 du.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FillingPacketRequestCorrector, Nothing)
-                Using frm As New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(exp, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.Union)
+                Using frm As New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(exp, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.KO)
                     rp.SetOwner(frm)
                     frm.ShowDialog(Me)
                 End Using

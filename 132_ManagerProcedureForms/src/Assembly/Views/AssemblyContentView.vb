@@ -433,7 +433,7 @@ Namespace Assembly.Views
         ''' certificate, or Nothing if none was chosen. Ignore returns the literal "Без
         ''' сертификата". Any other dialog result returns Nothing.
         ''' </summary>
-        Function ShowDigitalSignatureDialog(jsonManagerProcedureList As String) As String Implements IPdfForm.ShowDigitalSignatureDialog, IExternalDocuments.ShowDigitalSignatureDialog
+        Function ShowDigitalSignatureDialog(jsonManagerProcedureList As String) As String Implements IExternalDocuments.ShowDigitalSignatureDialog
             MIRENOR.API.WebBrowserSettings.UserCacheFolder = IO.Path.Combine(Environment.GetFolderPath(
                                                                  Environment.SpecialFolder.ApplicationData),
                                                                  "EvvoTo\AMA\WebView2_Cache\")
