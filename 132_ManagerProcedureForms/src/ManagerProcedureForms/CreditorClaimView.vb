@@ -48,7 +48,7 @@ Public Class CreditorClaimView
 
 #Region "Public Methods"
 
-    Public Overrides Function GetViewType() As Type
+    Public Function GetViewType() As Type
         Return GetType(CreditorClaimView)
     End Function
 
