@@ -181,7 +181,7 @@ public class RowStepTests
         using (var db = new TestDatabase(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql"))))
         {
             Guid sold = Guid.NewGuid(), unsold = Guid.NewGuid();
-            db.Execute("INSERT INTO DeptorsDebt (ID, debt_sale) VALUES (@p0, '{\"isSold\":true,\"soldSum\":\"1500\"}'), (@p1, '{\"isSold\":false,\"soldSum\":\"\"}')", sold, unsold);
+            db.Execute("INSERT INTO DeptorsDebt (ID, debt_sale, analyse_revision) VALUES (@p0, '{\"isSold\":true,\"soldSum\":\"1500\"}', '3'), (@p1, '{\"isSold\":false,\"soldSum\":\"\"}', NULL)", sold, unsold);
 
             new DebtorDebtUpdateAnalyse3150to31501().Update(db.Connection, null);
 
@@ -189,6 +189,23 @@ public class RowStepTests
             Assert.Equal(1500m, db.Scalar("SELECT price_sold FROM DeptorsDebt WHERE ID = @p0", sold));
             Assert.Equal(0m, db.Scalar("SELECT price_sold FROM DeptorsDebt WHERE ID = @p0", unsold));
             Assert.Equal(0m, db.Scalar("SELECT ExactSumm FROM DeptorsDebt WHERE ID = @p0", unsold));
+        }
+    }
+
+    [Fact]
+    public void AnalysisJsonMovesToItsColumnsAndWrittenOffReceivablesWithARequestGetTheirLetterAndDebitedSum()
+    {
+        using (var db = new TestDatabase(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql"))))
+        {
+            Guid id = Guid.NewGuid();
+            db.Execute("INSERT INTO DeptorsDebt (ID, Summ, DebtStatus, has_request, analyse_data) VALUES (@p0, 700, 2, TRUE, " +
+                       "'{\"краткоеОписание\":\"Долг\",\"ссылкаНаСправку\":\"http://a\",\"оценочнаяСтоимостьЗадолженности\":\"100\"}')", id);
+
+            new DebtorDebtUpdateAnalyse3140to3150().Update(db.Connection, null);
+
+            Assert.Equal(700m, db.Scalar("SELECT sum_debited FROM DeptorsDebt WHERE ID = @p0", id));
+            Assert.Contains("\"IsSend\":true", (string)db.Scalar("SELECT debt_pretenzion FROM DeptorsDebt WHERE ID = @p0", id));
+            Assert.Equal("Долг|100|http://a", db.Scalar("SELECT analyse_data || '|' || analyse_price || '|' || analyse_url FROM DeptorsDebt WHERE ID = @p0", id));
         }
     }
 }

@@ -237,6 +237,7 @@ namespace OBVEVO.DBUpdate.DebtorDebtUpdate
 
                     var result = new DeptorsDebtDS();
                     IDbDataAdapter adapter = conn.GetAdapter();
+                    adapter.TableMappings.Add("Table", "DeptorsDebt");
                     adapter.SelectCommand = command;
                     adapter.Fill(result);
                     return result;
@@ -304,10 +305,56 @@ namespace OBVEVO.DBUpdate.DebtorDebtUpdate
                     command.CommandText = sqlText;
                     command.Transaction = updateTrans;
 
-                    // The update command carries no parameters, so the adapter must supply or map
-                    // them itself.
+                    // The parameters are bound by source column name, so the adapter takes each
+                    // row's current values. The sizes follow the column widths, where 0 means no
+                    // length limit is set.
+                    command.AddParameterWithoutValue("@manproc_id", DbType.Guid, 0, "manproc_id");
+                    command.AddParameterWithoutValue("@DebtNumber", DbType.Int32, 4, "DebtNumber");
+                    command.AddParameterWithoutValue("@DebitorName", DbType.String, 255, "DebitorName");
+                    command.AddParameterWithoutValue("@DebitorAddress", DbType.String, 255, "DebitorAddress");
+                    command.AddParameterWithoutValue("@Summ", DbType.Double, 8, "Summ");
+                    command.AddParameterWithoutValue("@DebtDate", DbType.DateTime, 0, "DebtDate");
+                    command.AddParameterWithoutValue("@DebtValue", DbType.Double, 8, "DebtValue");
+                    command.AddParameterWithoutValue("@ExactSumm", DbType.Double, 8, "ExactSumm");
+                    command.AddParameterWithoutValue("@ExactDate", DbType.DateTime, 0, "ExactDate");
+                    command.AddParameterWithoutValue("@WriteBase", DbType.String, 255, "WriteBase");
+                    command.AddParameterWithoutValue("@WriteDate", DbType.DateTime, 0, "WriteDate");
+                    command.AddParameterWithoutValue("@DebtStatus", DbType.Int32, 1, "DebtStatus");
+                    command.AddParameterWithoutValue("@inn", DbType.String, 50, "inn");
+                    command.AddParameterWithoutValue("@debitor_ogrn", DbType.String, 50, "debitor_ogrn");
+                    command.AddParameterWithoutValue("@comment", DbType.String, 0, "comment");
+                    command.AddParameterWithoutValue("@author", DbType.Guid, 0, "author");
+                    command.AddParameterWithoutValue("@item_sold", DbType.Boolean, 1, "item_sold");
+                    command.AddParameterWithoutValue("@price_sold", DbType.Double, 8, "price_sold");
+                    command.AddParameterWithoutValue("@date_sold", DbType.DateTime, 0, "date_sold");
+                    command.AddParameterWithoutValue("@sold_contract_number", DbType.String, 50, "sold_contract_number");
+                    command.AddParameterWithoutValue("@item_exclude", DbType.Boolean, 1, "item_exclude");
+                    command.AddParameterWithoutValue("@has_request", DbType.Boolean, 1, "has_request");
+                    command.AddParameterWithoutValue("@debt_document_reason", DbType.String, 255, "debt_document_reason");
+                    command.AddParameterWithoutValue("@debt_date_reason", DbType.DateTime, 0, "debt_date_reason");
+                    command.AddParameterWithoutValue("@debt_number_reason", DbType.String, 255, "debt_number_reason");
+                    command.AddParameterWithoutValue("@analyse_request_hash", DbType.String, 32, "analyse_request_hash");
+                    command.AddParameterWithoutValue("@analyse_data", DbType.String, 0, "analyse_data");
+                    command.AddParameterWithoutValue("@analyse_revision", DbType.String, 0, "analyse_revision");
+                    command.AddParameterWithoutValue("@analyse_price", DbType.String, 0, "analyse_price");
+                    command.AddParameterWithoutValue("@analyse_url", DbType.String, 0, "analyse_url");
+                    command.AddParameterWithoutValue("@debitor_contact_id", DbType.Guid, 0, "debitor_contact_id");
+                    command.AddParameterWithoutValue("@debt_pretenzion", DbType.String, 0, "debt_pretenzion");
+                    command.AddParameterWithoutValue("@debt_court", DbType.String, 0, "debt_court");
+                    command.AddParameterWithoutValue("@debt_executive_documents", DbType.String, 0, "debt_executive_documents");
+                    command.AddParameterWithoutValue("@debtor_bankruptcy", DbType.String, 0, "debtor_bankruptcy");
+                    command.AddParameterWithoutValue("@debt_sale", DbType.String, 0, "debt_sale");
+                    command.AddParameterWithoutValue("@allow_send_to_mimelio", DbType.Boolean, 1, "allow_send_to_mimelio");
+                    command.AddParameterWithoutValue("@sum_debited", DbType.Double, 8, "sum_debited");
+                    command.AddParameterWithoutValue("@sum_exacted", DbType.Double, 8, "sum_exacted");
+                    command.AddParameterWithoutValue("@sum_repaid_debtor", DbType.Double, 8, "sum_repaid_debtor");
+                    command.AddParameterWithoutValue("@id", DbType.Guid, 0, "ID");
+
                     var adapter = conn.GetAdapter();
                     adapter.UpdateCommand = command;
+                    // The typed DataSet holds the table under the name DeptorsDebt. Without this
+                    // mapping, Update would look for a table named "Table".
+                    adapter.TableMappings.Add("Table", "DeptorsDebt");
                     adapter.Update(ds);
                 }
             }

@@ -179,7 +179,7 @@ namespace OBVEVO.DBUpdate.DebtorDebtUpdate
                     command.AddParameterWithoutValue("@debt_number_reason", DbType.String, 255, "debt_number_reason");
                     command.AddParameterWithoutValue("@analyse_request_hash", DbType.String, 32, "analyse_request_hash");
                     command.AddParameterWithoutValue("@analyse_data", DbType.String, 0, "analyse_data");
-                    command.AddParameterWithoutValue("@analyse_revision", DbType.Int32, 8, "analyse_revision");
+                    command.AddParameterWithoutValue("@analyse_revision", DbType.String, 0, "analyse_revision");
                     command.AddParameterWithoutValue("@analyse_price", DbType.String, 0, "analyse_price");
                     command.AddParameterWithoutValue("@analyse_url", DbType.String, 0, "analyse_url");
                     command.AddParameterWithoutValue("@debitor_contact_id", DbType.Guid, 0, "debitor_contact_id");
