@@ -5,7 +5,6 @@ using c = Interop.Mimelio.efrsb;
 using log4net;
 using OBVEVO.Common;
 using OBVEVO.Domain.Efrsb;
-using OBVEVO.Domain.Exceptions;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -119,7 +118,7 @@ namespace GARTARO.Data.CS.FedresursMessages.LoadFedresursMessages
             c.license_token = token;
             // base_url is static, so this sets the address for every Client in the process, not
             // only this instance.
-            Client.base_url = Settings.Instance.BaseEfrsbUrl;
+            Client.base_url = OBVEVO.Common.Settings.Instance.BaseEfrsbUrl;
 
             var savedMessageCount = 0;
             // A batch of exactly this size means the server may hold more, so the loop asks again.
