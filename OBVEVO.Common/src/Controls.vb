@@ -9,6 +9,9 @@ Public Class DatePicker
 
     Private _popup As Form
 
+    ''' <summary>Raised with the chosen date's text; a handler that writes it itself sets changed.</summary>
+    Public Event InsertDate(text As String, ByRef changed As Boolean)
+
     Public Sub New()
         Size = New Size(16, 16)
         SetStyle(ControlStyles.Selectable, False)
@@ -53,7 +56,9 @@ Public Class DatePicker
         _popup.Controls.Add(calendar)
         _popup.ClientSize = calendar.Size
         AddHandler calendar.DateSelected, Sub(s, args)
-                                              target.Text = Util.GetDate(args.Start, DateFormat)
+                                              Dim changed As Boolean
+                                              RaiseEvent InsertDate(Util.GetDate(args.Start, DateFormat), changed)
+                                              If Not changed Then target.Text = Util.GetDate(args.Start, DateFormat)
                                               _popup.Close()
                                           End Sub
         AddHandler calendar.KeyDown, Sub(s, args)
@@ -65,6 +70,84 @@ Public Class DatePicker
                                           If target.CanFocus Then target.Focus()
                                       End Sub
         _popup.Show(FindForm())
+    End Sub
+End Class
+
+''' <summary>
+''' A link reading PrefixText + the date in DateFormat + PostfixText; a click on it opens a month
+''' calendar, and the date chosen there becomes DateTimeVal and the link's text.
+''' </summary>
+Public Class LinkDatePicker
+    Inherits LinkLabel
+
+    Private _dateTimeVal As Date
+    Private _dateFormat As String = "dd.MM.yyyy"
+    Private _prefixText As String = ""
+    Private _postfixText As String = ""
+
+    Public Property DateTimeVal As Date
+        Get
+            Return _dateTimeVal
+        End Get
+        Set(value As Date)
+            _dateTimeVal = value
+            UpdateText()
+        End Set
+    End Property
+
+    Public Property DateFormat As String
+        Get
+            Return _dateFormat
+        End Get
+        Set(value As String)
+            _dateFormat = value
+            UpdateText()
+        End Set
+    End Property
+
+    Public Property PrefixText As String
+        Get
+            Return _prefixText
+        End Get
+        Set(value As String)
+            _prefixText = If(value, "")
+            UpdateText()
+        End Set
+    End Property
+
+    Public Property PostfixText As String
+        Get
+            Return _postfixText
+        End Get
+        Set(value As String)
+            _postfixText = If(value, "")
+            UpdateText()
+        End Set
+    End Property
+
+    Private Sub UpdateText()
+        Dim dateText As String = _dateTimeVal.ToString(_dateFormat)
+        Text = _prefixText & dateText & _postfixText
+        LinkArea = New LinkArea(_prefixText.Length, dateText.Length)
+    End Sub
+
+    Protected Overrides Sub OnLinkClicked(e As LinkLabelLinkClickedEventArgs)
+        MyBase.OnLinkClicked(e)
+        Dim calendar As New MonthCalendar With {.MaxSelectionCount = 1}
+        If _dateTimeVal >= calendar.MinDate AndAlso _dateTimeVal <= calendar.MaxDate Then calendar.SetDate(_dateTimeVal)
+        Dim popup As New Form With {.FormBorderStyle = FormBorderStyle.None, .ShowInTaskbar = False, .StartPosition = FormStartPosition.Manual,
+                                    .Location = PointToScreen(New Point(0, Height))}
+        popup.Controls.Add(calendar)
+        popup.ClientSize = calendar.Size
+        AddHandler calendar.DateSelected, Sub(s, args)
+                                              popup.Close()
+                                              DateTimeVal = args.Start
+                                          End Sub
+        AddHandler calendar.KeyDown, Sub(s, args)
+                                         If args.KeyCode = Keys.Escape Then popup.Close()
+                                     End Sub
+        AddHandler popup.Deactivate, Sub(s, args) popup.Close()
+        popup.Show(FindForm())
     End Sub
 End Class
 
