@@ -91,7 +91,7 @@ namespace MeetingEstimates
 					// создаём задачу
 					var backgroundTask = BackgroundTasksController.NewInfo(userRow.user_id, 
                                                                            TaskOperationType.SendingReportToCreditorsViaEmail,
-                                                                           BackgroundTasksController.ConvertTo(massReportAction, ReportStatus.ReadyForEmail));
+                                                                           BackgroundTasksController.ConvertTo(massReportAction, ReportStatus.CreditorSent));
 					// Marking the reports and inserting the task commit together, so a failure
 					// leaves no report flagged without a task.
 					trans = conn.BeginTransaction();
@@ -129,7 +129,7 @@ namespace MeetingEstimates
 			{
 				ReportList = reportList,
 				IsMassAction = true,
-				ReportAction = ReportStatus.ReadyForEmail
+				ReportAction = ReportStatus.CreditorSent
 			};
 		}
 
@@ -186,6 +186,9 @@ namespace MeetingEstimates
 
 		private static string GetReportStatusInCondition(string statusColumn, params ReportStatus[] reportStatuses) =>
 			 $"{statusColumn} IN ({string.Join(", ", reportStatuses.Select(status => EnumSqlString(status)))})";
+
+		private static string GetReportStatusCondition(string statusColumn) =>
+			GetReportStatusInCondition(statusColumn, ReportStatus.Ready, ReportStatus.Approved, ReportStatus.Sent);
 
 		private static List<ProcedureReportRow> GetReportsForSendingReportsToCreditorsByEmailForDaysBefore(IDbConnection connection, DateTime periodEndDate, Guid managerId)
 		{

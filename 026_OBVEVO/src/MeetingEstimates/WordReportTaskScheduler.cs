@@ -113,7 +113,7 @@ namespace MeetingEstimates
 
 					// создаём задачу
 					var backgroundTask = BackgroundTasksController.NewInfoForGenerationReportAU(userRow.user_id, 
-                                        BackgroundTasksController.ConvertTo(massReportAction, ReportStatus.ReadyForEmail));
+                                        BackgroundTasksController.ConvertTo(massReportAction, ReportStatus.CreditorSent));
 
 					// The transaction starts after all reads, so only the report inserts and the
 					// task insert are atomic; if one insert fails, the catch rolls all of them
@@ -175,14 +175,14 @@ namespace MeetingEstimates
 			{
 				ReportList = reports,
 				IsMassAction = true,
-				ReportAction = ReportStatus.NotReady
+				ReportAction = ReportStatus.None
 			};
 
 			return massReportAction;
 		}
 
 		/// <summary>
-		/// Возвращает заполненный отчет со статусом ReportStatus.Reviewed для выполннения массовых операций за определенное количество дней до окончания квартала
+		/// Возвращает заполненный отчет со статусом ReportStatus.BackgroundProcessing для выполннения массовых операций за определенное количество дней до окончания квартала
 		/// </summary>
 		private static Report GetReportForWordMassForDaysBefore(Guid procedureId, Guid managerId, Quarter quarter)
 		{
@@ -192,7 +192,7 @@ namespace MeetingEstimates
 				ManagerId = managerId,
 				PeriodStartDate = quarter.StartDate,
 				PeriodEndDate = quarter.EndDate,
-				Status = ReportStatus.Reviewed
+				Status = ReportStatus.BackgroundProcessing
 			};
 		}
 
