@@ -2,15 +2,12 @@ using log4net;
 using Newtonsoft.Json;
 using OBVEVO.Common.CS;
 using OBVEVO.DataExchange;
-using OBVEVO.DataExchange.IntegrationService;
-using OBVEVO.DataExchange.IntegrationService.tmp;
 using System;
 using System.Data;
 using System.Linq;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using OBVEVO.DataExchange.CommonModel.Mimelio.Mimelio;
-using OBVEVO.Data.Common;
+using GARTARO.Data.CS;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using Interop.Mimelio.Subsidiary;
@@ -150,7 +147,7 @@ namespace ClaimReceiptEstimates
 
           // Only a Created task is stored with its id and polled; any other status records the
           // failure time, which starts the 24-hour hold above.
-          if (taskData.StatusId == ControlPersonTaskStatuses.Created)
+          if (taskData.StatusId == ControlPersonTaskStatuses.Create)
           {
             mimelioCpBO.SaveMimelioControlPersonSavedTaskData(manProcId, taskData.Id.Value, debtorInn, debtorOgrn);
             SendMessage("  ..запрос отправлен.");
@@ -159,7 +156,7 @@ namespace ClaimReceiptEstimates
           }
           else
           {
-            if (taskData.StatusId == ControlPersonTaskStatuses.Failed && api.IsOrganizationNotFoundError(taskData))
+            if (taskData.StatusId == ControlPersonTaskStatuses.Error && api.IsOrganizationNotFoundError(taskData))
             {
               mimelioCpBO.SaveMimelioControlPersonLoadDateIfFail(manProcId, debtorInn, debtorOgrn, DateTime.Now);
               SendMessage("  ..По указанной процедуре не удалось найти данных о КДЛ.");
@@ -298,12 +295,12 @@ namespace ClaimReceiptEstimates
         {
           // The result was already removed on the service: the saved row is deleted so the next
           // exchange sends a fresh request, and polling stops for this procedure.
-          case ControlPersonTaskStatuses.Duplicate:
+          case ControlPersonTaskStatuses.Delete:
             //Задание было выполнено ранее, очищаем TaskId
             mimelioCpBO.DeleteMimelioSavedTaskData(manProcId);
             loaded.Add(procedure);
             return false;
-          case ControlPersonTaskStatuses.Completed:
+          case ControlPersonTaskStatuses.Complete:
             uint taskId = status.Id.Value;
             IList<MimelioControlPersonV2> cps = null;
             cps = GetControlPersonList(api, procedureName, taskId);
@@ -359,15 +356,15 @@ namespace ClaimReceiptEstimates
         ControlPersonTaskData taskData = api.GetTaskStatus(taskId);
         switch (taskData.StatusId)
         {
-          case ControlPersonTaskStatuses.Completed:
+          case ControlPersonTaskStatuses.Complete:
             SendMessage("  ..сбор данных выполнен.");
             break;
-          case ControlPersonTaskStatuses.Created:
-          case ControlPersonTaskStatuses.Scheduled:
-          case ControlPersonTaskStatuses.ProcessingRelatedParties:
+          case ControlPersonTaskStatuses.Create:
+          case ControlPersonTaskStatuses.Wait:
+          case ControlPersonTaskStatuses.Work:
             SendMessage("  ..сбор данных о КДЛ ещё не завершён.");
             break;
-          case ControlPersonTaskStatuses.Duplicate:
+          case ControlPersonTaskStatuses.Delete:
             SendErrorMessage("  ..результаты сбора данных о КДЛ были удалены.");
             SendErrorMessage("");
             SendErrorMessage("  Для загрузки списка КДЛ по процедуре, попробуйте повторить обмен данных.");
@@ -385,13 +382,13 @@ namespace ClaimReceiptEstimates
         // can act on it.
         switch (ex.TaskData.StatusId)
         {
-          case ControlPersonTaskStatuses.Failed:
+          case ControlPersonTaskStatuses.Error:
             SendErrorMessage("  ..сбор данных завершился с ошибкой.");
             SendErrorMessage("  Причина: \"{0}\".", ex.TaskData.Error);
             SendErrorMessage("");
             SendErrorMessage("  Для загрузки списка КДЛ по процедуре, попробуйте повторить обмен данных.");
             break;
-          case ControlPersonTaskStatuses.Duplicate:
+          case ControlPersonTaskStatuses.Delete:
             SendErrorMessage("  ..результаты сбора данных о КДЛ были удалены.");
             SendErrorMessage("");
             SendErrorMessage("  Для загрузки списка КДЛ по процедуре, попробуйте повторить обмен данных.");
@@ -584,7 +581,7 @@ namespace ClaimReceiptEstimates
     private ContactInfo ConvertContactFromCp(MimelioControlPersonV2 cp)
     {
       var contactInfo = new ContactInfo();
-      if (cp.ContactType == ControlPersonContactTypes.Physical)
+      if (cp.ContactType == ControlPersonContactTypes.Person)
       {
         contactInfo.Lastname = cp.Lastname;
         contactInfo.Firstname = cp.Firstname;
@@ -595,7 +592,7 @@ namespace ClaimReceiptEstimates
         // Organisations store their name in Lastname and leave the other name fields empty.
         contactInfo.Lastname = cp.Name;
       }
-      contactInfo.IsPhysical = cp.ContactType == ControlPersonContactTypes.Physical;
+      contactInfo.IsPhysical = cp.ContactType == ControlPersonContactTypes.Person;
       contactInfo.Inn = cp.Inn;
       contactInfo.Ogrn = cp.Ogrn;
       return contactInfo;
