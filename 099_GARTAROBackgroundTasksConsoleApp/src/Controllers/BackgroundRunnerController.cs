@@ -137,7 +137,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                 Report.Информация_для_отчета_АУ reportInfo = null;
                 GenerationReport generationReport = null;
 
-                // Marks the procedure Skipped and deletes its Skipped report for the current
+                // Marks the procedure Skipped and deletes its BackgroundProcessing report for the current
                 // quarter. reportInfo is set only after data collection, so an early skip writes
                 // no detail line.
                 void SkipReport()
@@ -263,8 +263,8 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
 
                     // The mass report row is re-checked right before the Word file is produced,
                     // because another actor may have created or changed the report for this
-                    // quarter while data was being collected; any status other than Skipped or
-                    // Empty aborts this item.
+                    // quarter while data was being collected; any status other than BackgroundProcessing
+                    // or None aborts this item.
                     if (!CanTheTaskContinue(massReportDAO, item.Key, currentQuarter.EndDate))
                     {
                         SkipReport();
@@ -289,7 +289,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                     }
 
                     // Checked again after the file is written and before the status update, so a
-                    // report taken over during generation is not overwritten with OnPreparation.
+                    // report taken over during generation is not overwritten with Stored.
                     if (!CanTheTaskContinue(massReportDAO, item.Key, currentQuarter.EndDate))
                     {
                         SkipReport();
@@ -297,7 +297,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                     }
 
                     backgroundTasksInfo.AddTaskDetail("Обновление статуса отчета в БД: «На редактировании»");
-                    operation.CatchAction(generationReport, ReportStatus.OnPreparation, backgroundTasksInfo.AuthorId);
+                    operation.CatchAction(generationReport, ReportStatus.Stored, backgroundTasksInfo.AuthorId);
 
                     reportList.ManagerProcedures[item.Key].GenerationReportStatus = GenerationReportStatusType.Completed;
 
@@ -471,7 +471,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
 
         /// <summary>
         /// A procedure may be processed only when it has no report for the period yet, or its
-        /// existing report is Skipped or Empty; every other status means the report is already
+        /// existing report is BackgroundProcessing or None; every other status means the report is already
         /// owned and must not be regenerated.
         /// </summary>
         private bool CanTheTaskContinue(MassReportDAO dao, Guid manProcId, DateTime periodEndDate)
@@ -483,11 +483,11 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                 return true;
             }
 
-            return report.Status == ReportStatus.Skipped || report.Status == ReportStatus.Empty;
+            return report.Status == ReportStatus.BackgroundProcessing || report.Status == ReportStatus.None;
         }
 
         /// <summary>
-        /// Defaults to removing only Skipped reports for the period, and notifies listeners
+        /// Defaults to removing only BackgroundProcessing reports for the period, and notifies listeners
         /// afterwards.
         /// </summary>
         private void DeleteByStatus(
@@ -495,7 +495,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
             Guid manProcId,
             DateTime periodEndDate,
             BackgroundTasksInfo info,
-            ReportStatus reportStatus = ReportStatus.Skipped)
+            ReportStatus reportStatus = ReportStatus.BackgroundProcessing)
         {
             dao.DeleteByStatus(manProcId, periodEndDate, reportStatus);
             UpdateView(info);

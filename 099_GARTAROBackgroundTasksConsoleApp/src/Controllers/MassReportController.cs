@@ -34,7 +34,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
         {
             ChangeDocumentEditability(reportInfo, false, sendMessage);
 
-            UpdateReportInfoByStatus(reportInfo, ReportStatus.Prepared, sendMessage);
+            UpdateReportInfoByStatus(reportInfo, ReportStatus.Ready, sendMessage);
         }
 
         /// <summary>
@@ -43,7 +43,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
         /// <param name="reportInfo"></param>
         private static void ApproveReport(Report reportInfo, Action<string> sendMessage = null)
         {
-            UpdateReportInfoByStatus(reportInfo, ReportStatus.Availible, sendMessage);
+            UpdateReportInfoByStatus(reportInfo, ReportStatus.Approved, sendMessage);
         }
 
         /// <summary>
@@ -122,7 +122,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
             int targetIdx = ws.IndexOf(targetStatus);
             if (targetIdx == -1) return; // неизвестный итоговый статус
 
-            int currentIdx = reportInfo.Status == ReportStatus.Unknown ? -1 : ws.IndexOf(reportInfo.Status);
+            int currentIdx = reportInfo.Status == ReportStatus.None ? -1 : ws.IndexOf(reportInfo.Status);
             if (targetIdx <= currentIdx) return; // уже на целевом/выше
 
             // Двигаемся строго по порядку шагов
@@ -162,11 +162,11 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
         {
             switch (status)
             {
-                case ReportStatus.OnEdit:
+                case ReportStatus.Stored:
                     return "На редактировании";
-                case ReportStatus.Prepared:
+                case ReportStatus.Ready:
                     return "Готов";
-                case ReportStatus.Availible:
+                case ReportStatus.Approved:
                     return "Утвержден";
                 case ReportStatus.Sent:
                     return "Отправлен";
@@ -194,12 +194,12 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
 
             reportInfo.PeriodEndDate = quarter.EndDate;
 
-            if (reportInfo.Status >= ReportStatus.Prepared)
+            if (reportInfo.Status >= ReportStatus.Ready)
             {
                 reportInfo.ReadyDate = DateTime.Now;
             }
 
-            if (reportInfo.Status >= ReportStatus.Availible)
+            if (reportInfo.Status >= ReportStatus.Approved)
             {
                 reportInfo.ApproveDate = DateTime.Now;
             }
@@ -222,7 +222,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
         {
             try
             {
-                var reportPath = Path.Combine(Path.Combine(GetProcedureFolderPath(report.ManProcId), AMAFileStorage.MassReport.GetFolderName()), report.FileName + ".doc");
+                var reportPath = Path.Combine(Path.Combine(GetProcedureFolderPath(report.ManProcId), AMAFileStorage.Report.GetFolderName()), report.FileName + ".doc");
 
                 if (!File.Exists(reportPath)) return;
 
@@ -260,9 +260,9 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
         private static readonly Dictionary<ReportStatus, ReportTransitionHandler> ReportStatusTransition =
             new Dictionary<ReportStatus, ReportTransitionHandler>()
         {
-            {ReportStatus.OnEdit,        StoreReport},
-            {ReportStatus.Prepared,      PreapreReport},
-            {ReportStatus.Availible,     ApproveReport},
+            {ReportStatus.Stored,        StoreReport},
+            {ReportStatus.Ready,      PreapreReport},
+            {ReportStatus.Approved,     ApproveReport},
             {ReportStatus.Sent,  SendReport},
             {ReportStatus.CreditorSent,  CreditorSendReport},
         };

@@ -53,7 +53,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Operations
             try
             {
                 WriteMessage(controller, CHECK_FILE_IN_FM_TEXT);
-                // For NoCreate the source path is empty and File.Copy throws, which goes through
+                // For Stored the source path is empty and File.Copy throws, which goes through
                 // the catch and is rethrown.
                 File.Copy(GetReportPathInStorage(reportInfo, controller), wordPath);
 
@@ -105,7 +105,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Operations
                 string newPdfPath = Path.Combine(
                     Path.Combine(
                         controller.GetProcedureFolderPath(reportInfo.ManProcId),
-                        AMAFileStorageExtension.GetFolderName(AMAFileStorage.SentReports)),
+                        AMAFileStorageExtension.GetFolderName(AMAFileStorage.Report)),
                     reportInfo.FileName + ".pdf");
                 File.Copy(pdfPath, newPdfPath, true);
                 File.Delete(pdfPath);
@@ -161,11 +161,11 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Operations
         private static string GetReportPathInStorage(Report report, GenerationReportAuPhysicalController controller)
         {
             // Returns empty for a report that was never created; the caller does not check this.
-            if(report.Status == ReportStatus.NoCreate)
+            if(report.Status == ReportStatus.Stored)
                 return string.Empty;
             return Path.Combine(
                 controller.GetProcedureFolderPath(report.ManProcId),
-                AMAFileStorageExtension.GetFolderName(AMAFileStorage.SentReports),
+                AMAFileStorageExtension.GetFolderName(AMAFileStorage.Report),
                 report.FileName + ".doc");
         }
 

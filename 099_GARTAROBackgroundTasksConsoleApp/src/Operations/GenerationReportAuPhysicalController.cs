@@ -18,7 +18,7 @@ using OBVEVO.Data.BO;
 using OBVEVO.Domain.FileStorage;
 using OBVEVO.Domain.MassReport;
 using OBVEVO.SharpUtils;
-using Word;
+using Word = Microsoft.Office.Interop.Word;
 using Attachment = OBVEVO.Domain.MassReport.Attachment;
 using OBVEVO.Reports;
 using ManagerProcedureRow = OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow;
@@ -261,7 +261,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Operations
         }
 
         /// <summary>
-        /// A status of New only records intent, so nothing is generated or saved. Any other status
+        /// A status of None only records intent, so nothing is generated or saved. Any other status
         /// stamps the dates, sets the file lock, fills attachments, saves the report and then
         /// removes temp files.
         /// </summary>
@@ -269,7 +269,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Operations
         {
             try
             {
-                if ( actionStatus != ReportStatus.New )
+                if ( actionStatus != ReportStatus.None )
                 {
                     MakeReport( report, actionStatus );
 
@@ -294,7 +294,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Operations
             // The period always comes from the quarter containing the current date, not from any
             // date stored on the report.
             var currentQuarter = QuarterHelper.GetQuarterByDate( DateTime.Now );
-            var makeEditable = newStatus == ReportStatus.Rework;
+            var makeEditable = newStatus == ReportStatus.Stored;
 
             report.Status = newStatus;
 
@@ -307,23 +307,23 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Operations
             report.PeriodStartDate = currentQuarter.StartDate;
             report.PeriodEndDate = currentQuarter.EndDate;
 
-            // Only Rework unlocks the file. Every other status makes the stored .doc read-only.
+            // Only Stored unlocks the file. Every other status makes the stored .doc read-only.
             ChangeDocumentEditability( report, makeEditable );
 
             // The dates rely on the numeric order of ReportStatus. Any status at or after
-            // AcceptRequired gets a ready date, and so on, so reordering the enum changes which
+            // Ready gets a ready date, and so on, so reordering the enum changes which
             // dates are set.
-            if ( newStatus >= ReportStatus.AcceptRequired )
+            if ( newStatus >= ReportStatus.Ready )
             {
                 report.ReadyDate = DateTime.Now;
             }
 
-            if ( newStatus >= ReportStatus.Accepted )
+            if ( newStatus >= ReportStatus.Approved )
             {
                 report.ApproveDate = DateTime.Now;
             }
 
-            if ( newStatus == ReportStatus.Sended )
+            if ( newStatus == ReportStatus.Sent )
             {
                 report.SentDate = DateTime.Now;
             }
@@ -631,7 +631,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Operations
 
                             if ( propSize == default( Size ) )
                             {
-                                propSize = GeneratorUtil.ProportionalScaleImage( image, width, height, out ratio );
+                                propSize = GeneratorUtil.ProportionalScaleImage( image, width, height, ref ratio );
                             }
 
                             image.Save( path, ImageFormat.Png );
