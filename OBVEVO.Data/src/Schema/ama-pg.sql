@@ -1917,3 +1917,20 @@ CREATE TABLE MajorBank (
     region text,
     bik text
 );
+
+-- a032
+-- A debtor's supervisory-authority contact, one per contact type (032 RegulationContactsBO through
+-- RegulationContactRepository): the authority's name, address, region, its id at the contact service and INN,
+-- and whether the manager allows sending it on.
+CREATE TABLE RegulationContact (
+    regulation_contact_id uuid PRIMARY KEY,
+    contact_id uuid,
+    debtor_id uuid,
+    contact_type text,
+    short_name text,
+    address text,
+    region_code integer,
+    uid text,
+    send_allowed boolean,
+    inn text
+);
