@@ -8,17 +8,17 @@ namespace App.Contacts
     /// <summary>
     /// Looks up passport-issuing subdivisions through the remote service client.
     /// </summary>
-    class SubdivisionProvider
+    class PassportsService
     {
         readonly Client _subdivisionClient;
 
-        public SubdivisionProvider(string url, string token)
+        public PassportsService(string url, string token)
         {
             _subdivisionClient = new Client(url);
             _subdivisionClient.license_token = token;
         }
 
-        public IEnumerable<SubdivisionInfo> GetSubdivisionList(string streamId)
+        public IEnumerable<SubdivisionInfo> GetSubdivisions(string streamId)
         {
             var subdivisions = _subdivisionClient.Запросить_список_подходящих_подразделений_по_строке(streamId);
 

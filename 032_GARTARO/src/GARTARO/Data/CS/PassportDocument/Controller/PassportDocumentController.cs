@@ -39,7 +39,7 @@ namespace GARTARO.Data.CS.PassportDocument.Controller
 
         public PassportDocumentController(string token)
         {
-            passportsService = new PassportsService(Settings.Instance.RvpsLink, token);
+            passportsService = new PassportsService(OBVEVO.Common.Settings.Instance.RvpsLink, token);
         }
         public IEnumerable<SubdivisionInfo> FindSubdivisionsByCode(string code)
         {
