@@ -30,26 +30,26 @@ namespace GARTARO.Data.CS.Mail
             {
                 // Checks run in priority order: a return beats a reply, and both beat every date
                 // test.
-                return MailOutResponseState.IsReturn;
+                return MailOutResponseState.Returned;
             }
 
             //Есть ответ
             if (hasReply)
             {
-                return MailOutResponseState.IsReply;
+                return MailOutResponseState.ResponseReceived;
             }
 
             //Нет пока даты отправки
             if (sendDate == default(DateTime) || sendDate > CurrentDate)
             {
                 // An unset send date, or one after the current date, both count as not yet sent.
-                return MailOutResponseState.Undefined;
+                return MailOutResponseState.Draft;
             }
 
             //Есть дата отправки, но нет даты ожидания
             if (responseWaitingDate == default(DateTime))
             {
-                return MailOutResponseState.WaitReplyNotDefined;
+                return MailOutResponseState.Sended;
             }
 
             //Есть дата отправки, но пока не наступила дата ожидания
@@ -57,11 +57,11 @@ namespace GARTARO.Data.CS.Mail
             {
                 // Only a wait date strictly after CurrentDate is still pending; on the day itself
                 // the result is WaitReplyOutOfDate.
-                return MailOutResponseState.WaitReplyNotStarted;
+                return MailOutResponseState.WaitingResponse;
             }
 
             //Все срок ожидания прошел
-            return MailOutResponseState.WaitReplyOutOfDate;
+            return MailOutResponseState.NoResponse;
 
         }
     }
