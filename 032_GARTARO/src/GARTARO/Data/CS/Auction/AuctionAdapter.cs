@@ -525,7 +525,7 @@ namespace GARTARO.Data.CS.Auction
         /// </summary>
         /// <param name="settings"></param>
         /// <returns></returns>
-        private WebProxy GetWebProxy(Settings settings)
+        private WebProxy GetWebProxy(OBVEVO.Common.Settings settings)
         {
             return new WebProxy(settings.AProxyServer, settings.AProxyPort);
         }
@@ -540,8 +540,8 @@ namespace GARTARO.Data.CS.Auction
             // Returns the body, or a fixed error text whose status comes from the failed response.
             // Network errors with no response are reported as BadRequest.
             var request = (HttpWebRequest)WebRequest.Create(url);
-            var s = Settings.Instance;
-            if (Settings.Instance.AUseProxy)
+            var s = OBVEVO.Common.Settings.Instance;
+            if (OBVEVO.Common.Settings.Instance.AUseProxy)
                 request.Proxy = GetWebProxy(s);
             try
             {
