@@ -15,6 +15,8 @@ namespace GARTARO.Domain
 
 		public string MiddleName { get; set; }
 
+		public string INN { get; set; }
+
 		public string ElrolorRegNum { get; set; }
 
 		public string RsitLogin { get; set; }

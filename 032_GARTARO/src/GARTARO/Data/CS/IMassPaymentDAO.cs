@@ -1,6 +1,7 @@
 using GARTARO.Data.CS.MassPayment.Model;
 using System;
 using OBVEVO.Domain.MassPayment;
+using MassRepaymentInfo = OBVEVO.Domain.MassPayment.MassRepaymentInfo;
 using OBVEVO.Domain.CreditorClaim;
 using System.Collections.Generic;
 using System.Data;

@@ -7,6 +7,7 @@ using GARTARO.Domain;
 using OBVEVO.Data;
 using GARTARO.Data.CS.MassPayment.Model;
 using OBVEVO.Domain.MassPayment;
+using MassRepaymentInfo = OBVEVO.Domain.MassPayment.MassRepaymentInfo;
 using OBVEVO.Domain.Bank;
 using OBVEVO.Common;
 
@@ -72,7 +73,7 @@ namespace GARTARO.Data.CS
             sb.Append ("WHERE ");
             sb.Append ("A.manproc_id=@manproc_id ORDER BY A.account_name");
 
-            AccountGroupDS ds = new AccountGroupDS ();
+            AccountDS ds = new AccountDS ();
             IDbDataAdapter adapter = Common.CreateDataAdapter (_connection);
             adapter.TableMappings.Add ("Table", "Account");
             try{
@@ -87,7 +88,7 @@ namespace GARTARO.Data.CS
             }
 
             List<AccountGroup> result = new List<AccountGroup>();
-            foreach (AccountGroupDS.AccountRow row in ds.Account){
+            foreach (AccountDS.AccountRow row in ds.Account){
                 AccountGroup item = new AccountGroup {AccountGroupId = row.account_id, ManProcId = row.manproc_id, Name = row.account_name};
                 if (!row.Isaccount_groupNull() && Enum.IsDefined(typeof (AccountingGroupsEnum), row.account_group)){
                     item.AccountType = (AccountingGroupsEnum)row.account_group;
@@ -672,7 +673,7 @@ namespace GARTARO.Data.CS
 	    {
 	        // The account lookup and the manager lookup run before the transaction begins, because
 	        // they take no transaction parameter.
-	        AccountGroup receivingSelfSpendingAccount = GetAccountGroups (manprocId).FirstOrDefault (a=>a.AccountType == AccountingGroupsEnum.ReceivingSelfSpending);
+	        AccountGroup receivingSelfSpendingAccount = GetAccountGroups (manprocId).FirstOrDefault (a=>a.AccountType == AccountingGroupsEnum.OwnFoundsAU);
             ManagerInfo manager = this.GetManagerInfo (manprocId);
             IDbTransaction tr = _connection.BeginTransaction(IsolationLevel.ReadCommitted);
 
@@ -812,11 +813,11 @@ namespace GARTARO.Data.CS
             // A new entry is its own root, which GetPaidClaimSum relies on.
             row.root_id = row.hist_id;
             ds.CreditorClaimHistory.AddCreditorClaimHistoryRow(row);
-            if (massRepaymentInfo.CreatingOutcomeType != MassPaymentCreatingOutcomeType.NoCreateOutcome)
+            if (massRepaymentInfo.CreatingOutcomeType != MassPaymentCreatingOutcomeType.None)
             {
                 // The outgoing amount is negative. SelectedAccountGroup must be set whenever
                 // outcomes are created. The debtor account may be null.
-                AccountTransactionInfo outgoing = new AccountTransactionInfo {AccountId = massRepaymentInfo.SelectedAccountGroup.Id, DeptorAccountId = massRepaymentInfo.SelectedAccount?.Id, Amount = -1 * sum, Payer = claim.CreditorName, DatePaid = massRepaymentInfo.RepaymentDate, IsConfirmed = massRepaymentInfo.CreatingOutcomeType == MassPaymentCreatingOutcomeType.CreateApprovedOutcome, TransactionType = (short)AccountTransactionTypeEnum.Outcome};
+                AccountTransactionInfo outgoing = new AccountTransactionInfo {AccountId = massRepaymentInfo.SelectedAccountGroup.Id, DeptorAccountId = massRepaymentInfo.SelectedAccount?.Id, Amount = -1 * sum, Payer = claim.CreditorName, DatePaid = massRepaymentInfo.RepaymentDate, IsConfirmed = massRepaymentInfo.CreatingOutcomeType == MassPaymentCreatingOutcomeType.Confirmed, TransactionType = (short)AccountTransactionType.Outcome};
 
                 string clean = Clean(manager);
 
@@ -826,12 +827,12 @@ namespace GARTARO.Data.CS
                 {
                     // вначале делаем прямой перевод требования
                     Guid mergeId = Guid.NewGuid ();
-                    outgoing.TransactionType = (short) AccountTransactionTypeEnum.Transfer;
+                    outgoing.TransactionType = (short) AccountTransactionType.Transfer;
                     outgoing.MergeId = mergeId;
 
                     // The incoming half mirrors the outgoing half. They share the merge id, the
                     // date and the confirmation flag, and differ only in account and sign.
-                    AccountTransactionInfo incoming = new AccountTransactionInfo { AccountId = spendingAccountId, Amount = sum, Payer = claim.CreditorName, DatePaid = outgoing.DatePaid, IsConfirmed = outgoing.IsConfirmed, TransactionType = (short) AccountTransactionTypeEnum.Transfer, MergeId = mergeId};
+                    AccountTransactionInfo incoming = new AccountTransactionInfo { AccountId = spendingAccountId, Amount = sum, Payer = claim.CreditorName, DatePaid = outgoing.DatePaid, IsConfirmed = outgoing.IsConfirmed, TransactionType = (short) AccountTransactionType.Transfer, MergeId = mergeId};
 
                     // The incoming half is inserted first, and only the outgoing id is stored on
                     // the history row.
@@ -1315,7 +1316,7 @@ INSERT INTO AccountTransaction (
 				adapter.TableMappings.Add ("Table", "Manager");
 				adapter.SelectCommand = selectCommand;
 				adapter.Fill (ds);
-				return new ManagerInfo { Id = ds.Manager[0].manager_id, Lastname = ds.Manager[0].lastname, Firstname = ds.Manager[0].firstname, Middlename = ds.Manager[0].middlename, INN = ds.Manager[0].inn};
+				return new ManagerInfo { Id = ds.Manager[0].manager_id, LastName = ds.Manager[0].lastname, FirstName = ds.Manager[0].firstname, MiddleName = ds.Manager[0].middlename, INN = ds.Manager[0].inn};
 			}
 		}
 
@@ -1330,25 +1331,25 @@ INSERT INTO AccountTransaction (
                 return string.Empty;
             }
             StringBuilder stringBuilder = new StringBuilder();
-	        if (manager.Lastname != string.Empty)
+	        if (manager.LastName != string.Empty)
 	        {
-	            stringBuilder.Append(manager.Lastname);
+	            stringBuilder.Append(manager.LastName);
 	        }
-	        if (manager.Firstname != string.Empty)
+	        if (manager.FirstName != string.Empty)
 	        {
 	            if (stringBuilder.Length > 0)
 	            {
                     stringBuilder.Append(" ");
 	            }
-	            stringBuilder.Append(manager.Firstname);
+	            stringBuilder.Append(manager.FirstName);
 	        }
-	        if (manager.Middlename != string.Empty)
+	        if (manager.MiddleName != string.Empty)
 	        {
 	            if (stringBuilder.Length > 0)
 	            {
                     stringBuilder.Append(" ");
 	            }
-	            stringBuilder.Append(manager.Middlename);
+	            stringBuilder.Append(manager.MiddleName);
 	        }
 	        return stringBuilder.ToString();
 	    }
