@@ -104,9 +104,10 @@ Namespace BO
             Return row
         End Function
 
-        ''' <summary>Saves the new meetings of the data set and returns the id of the first.</summary>
-        Public Shared Function Create(ByVal ds As AssemblyDS) As Guid
-            Return SaveNew(Adapter(), ds.Assembly, "assembly_id")
+        ''' <summary>Saves the new meetings of the data set and returns the first (AssemblyAdapter.CreateToDB hands it on).</summary>
+        Public Shared Function Create(ByVal ds As AssemblyDS) As AssemblyDS.AssemblyRow
+            SaveNew(Adapter(), ds.Assembly, "assembly_id")
+            Return ds.Assembly(0)
         End Function
 
         Public Shared Sub Update(ByVal ds As AssemblyDS)

@@ -209,7 +209,7 @@ Public Class PartCTests
         row.done = done
         row.incomplete = Not done
         ds.Assembly.AddAssemblyRow(row)
-        Return AssemblyBO.Create(ds)
+        Return AssemblyBO.Create(ds).assembly_id
     End Function
 
     <Fact>

@@ -81,11 +81,11 @@ namespace GARTARO.Data.CS.CreditorMeeting
             }
         }
 
-        public AssemblyAdapter(Guid manProcId, AssemblyType assemblyType = AssemblyType.Meeting)
+        public AssemblyAdapter(Guid manProcId, AssemblyType assemblyType = AssemblyType.Creditors)
             : this(AssemblyBO.GetCurrentAssemblyDS(manProcId, assemblyType))
         { }
 
-        public AssemblyAdapter(ManagerProcedureDS.ManagerProcedureRow procRow, AssemblyType assemblyType = AssemblyType.Meeting)
+        public AssemblyAdapter(ManagerProcedureDS.ManagerProcedureRow procRow, AssemblyType assemblyType = AssemblyType.Creditors)
             : this(AssemblyBO.GetCurrentAssemblyDS(procRow, assemblyType))
         {
         }
@@ -227,7 +227,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                 AssemblyDate = _dataMeeting.MeetingDate;
                 // Meetings on workers keep their acquaintance dates out of sync with the JSON.
-                if (Type != AssemblyType.MeetingOnWorkers)
+                if (Type != AssemblyType.Workers)
                 {
                     AssemblyDocBegin = _dataMeeting.BeginAcquaintance;
                     AssemblyDocEnd = _dataMeeting.EndAcquaintance;
@@ -564,7 +564,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
         {
             get
             {
-                return GetAgendaItemsByType(AgendaItemType.Primary);
+                return GetAgendaItemsByType(AgendaItemType.MainQuestion);
             }
         }
         /// <summary>
@@ -574,7 +574,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
         {
             get
             {
-                return GetAgendaItemsByType(AgendaItemType.Additional);
+                return GetAgendaItemsByType(AgendaItemType.AdditionalQuestions);
             }
         }
         /// <summary>
@@ -584,7 +584,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
         {
             get
             {
-                return GetAgendaItemsByType(AgendaItemType.General);
+                return GetAgendaItemsByType(AgendaItemType.RequestQuestion);
             }
         }
         /// <summary>
@@ -1459,11 +1459,11 @@ namespace GARTARO.Data.CS.CreditorMeeting
             if (DeptorBO.IsPhysical(deptor))
             {
                 var deptorDeclension = OBVEVO.Data.BO.DebtorDeclension.GetNameDeclension(deptor);
-                deptorname = DeclensionUtils.GetFullName(deptorDeclension, Padezh.Datelniy);
+                deptorname = DeclensionUtils.GetFullName(deptorDeclension, Padezh.Dative);
             }
             else
             {
-                deptorname = StringUtils.GetTextToPadezh(deptor.name, Padezh.Datelniy);
+                deptorname = DeclensionUtils.GetTextToPadezh(deptor.name, Padezh.Dative);
             }
 
             text.Append(ManagerProcedureBO.GetLongFoundation(managerProc.manproc_id, deptor.deptor_id, manager.manager_id, false, true));
@@ -1833,7 +1833,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                                 if (DeptorBO.IsPhysical(debtorRow))
                                 {
                                     var debtorDeclension = OBVEVO.Data.BO.DebtorDeclension.GetNameDeclension(debtorRow);
-                                    debt = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Datelniy);
+                                    debt = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Dative);
                                 }
                                 else
                                 {
@@ -1848,9 +1848,9 @@ namespace GARTARO.Data.CS.CreditorMeeting
                                 return String.Join(" ", (new string[] { msg, debt, manager.lastname, manager.firstname,
                                     manager.middlename }).Where(part => !String.IsNullOrEmpty(part)));
 
-                            case InitiatorType.CreditorsCommittee:
+                            case InitiatorType.CommCreditors:
                                 return "комитет кредиторов";
-                            case InitiatorType.InitiativeGroup:
+                            case InitiatorType.CreditorPerson:
                                 List<string> reti = new List<string>();
                                 if (!String.IsNullOrEmpty(row.LastName))
                                     reti.Add(row.LastName);
@@ -1859,7 +1859,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                                 if (!String.IsNullOrEmpty(row.MiddleName))
                                     reti.Add(row.MiddleName);
                                 return String.Join(" ", reti);
-                            case InitiatorType.OtherGroup:
+                            case InitiatorType.CreditorCompany:
                                 return String.IsNullOrEmpty(row.ShortName) ? row.FullName : row.ShortName;
                             default:
                                 throw new ArgumentException("Неизвестный тип инициатора собрания");
@@ -1900,13 +1900,13 @@ namespace GARTARO.Data.CS.CreditorMeeting
                                 // This takes the first procedure row for the id. It throws if the
                                 // id matches no procedure.
                                 var managerProcRow = ManagerProcedureBO.GetByProcedureId(procedureId).ManagerProcedure[0];
-                                string msg = ManagerTitleController.GetTitle(managerProcRow, Padezh.Imenitelniy, false, false, true);
+                                string msg = ManagerTitleController.GetTitle(managerProcRow, Padezh.Nominative, false, false, true);
 
                                 var debt = string.Empty;
                                 if (DeptorBO.IsPhysical(debtorRow))
                                 {
                                     var debtorDeclension = OBVEVO.Data.BO.DebtorDeclension.GetNameDeclension(debtorRow);
-                                    debt = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Datelniy);
+                                    debt = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Dative);
                                 }
                                 else
                                 {
@@ -1916,10 +1916,10 @@ namespace GARTARO.Data.CS.CreditorMeeting
                                 return String.Join(" ", (new string[] { msg, debt, manager.lastname, manager.firstname,
                                     manager.middlename }).Where(part => !String.IsNullOrEmpty(part)));
 
-                            case InitiatorType.CreditorsCommittee:
+                            case InitiatorType.CommCreditors:
                                 return "комитет кредиторов";
 
-                            case InitiatorType.InitiativeGroup:
+                            case InitiatorType.CreditorPerson:
                                 List<string> reti = new List<string>();
                                 if (!String.IsNullOrEmpty(row.LastName))
                                     reti.Add(row.LastName);
@@ -1929,7 +1929,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                                     reti.Add(row.MiddleName);
                                 return String.Join(" ", reti);
 
-                            case InitiatorType.OtherGroup:
+                            case InitiatorType.CreditorCompany:
                                 return String.IsNullOrEmpty(row.ShortName) ? row.FullName : row.ShortName;
 
                             default:
@@ -2029,11 +2029,11 @@ namespace GARTARO.Data.CS.CreditorMeeting
             string sroName;
             if (manager.IsshortsroNull())
             {
-                sroName = manager.IsmemberofNull() ? "____________" : ManagerBO.GetSroNameToPadezh(manager.memberof, Padezh.Datelniy);
+                sroName = manager.IsmemberofNull() ? "____________" : ManagerBO.GetSroNameToPadezh(manager.memberof, Padezh.Dative);
             }
             else
             {
-                sroName = ManagerBO.GetSroNameToPadezh(manager.shortsro, Padezh.Datelniy);
+                sroName = ManagerBO.GetSroNameToPadezh(manager.shortsro, Padezh.Dative);
             }
 
             string ogrnsro = manager.Issro_ogrnNull() ? "________________" : manager.sro_ogrn;
@@ -2052,8 +2052,8 @@ namespace GARTARO.Data.CS.CreditorMeeting
             string aboutManagerAssignment;
             String nameDat = string.Empty;
             var debtorDeclension = OBVEVO.Data.BO.DebtorDeclension.GetNameDeclension(deptor);
-            var nameImen = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Imenitelniy);
-            var nameDatel = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Datelniy);
+            var nameImen = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Nominative);
+            var nameDatel = DeclensionUtils.GetFullName(debtorDeclension, Padezh.Dative);
             var manProcType = GetProcedureType(managerProc.procedure_id);
 
             if (manProcType == ManagerProcedureType.DebtRestructuring ||
@@ -2322,7 +2322,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             if (authorsInfo.Contact.Count > 0)
             {
                 var author = authorsInfo.Contact[0];
-                string bdfond = ManagerProcedureExtension.GetFoundationTextForEFRSB((DocumentOnInproductionProcedure)(int)managerProc.beginFoundation, ManagerProcedureBO.CheckDBNull(author, "lastname", "____________"), managerProc.begin_foundation_court, true);
+                string bdfond = ManagerProcedureExtension.GetFoundationTextForEFRSB((OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)(int)managerProc.beginFoundation, ManagerProcedureBO.CheckDBNull(author, "lastname", "____________"), managerProc.begin_foundation_court, true);
                 foundation.Append(bdfond);
                 foundation.AppendFormat(" от {0} г. ", row.procedure_start.ToShortDateString());
                 if (!row.Isproc_start_resoluteNull())
@@ -2353,7 +2353,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             if (authorsInfo.Contact.Count > 0)
             {
                 var author = authorsInfo.Contact[0];
-                string bdfond = ManagerProcedureExtension.GetFoundationTextForEFRSB((DocumentOnInproductionProcedure)(int)managerProc.appointFoundation, ManagerProcedureBO.CheckDBNull(author, "lastname", "____________"), managerProc.appoint_foundation_court, false);
+                string bdfond = ManagerProcedureExtension.GetFoundationTextForEFRSB((OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)(int)managerProc.appointFoundation, ManagerProcedureBO.CheckDBNull(author, "lastname", "____________"), managerProc.appoint_foundation_court, false);
 
                 foundation.Append(bdfond);
                 foundation.AppendFormat(" от {0} г. ", row.assigned_manager_date.ToShortDateString());
@@ -2540,7 +2540,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
         }
 
 
-        private System.Collections.Generic.List<AgendaItem> GetAgendaItemsByType(AgendaItemType itemType = AgendaItemType.All)
+        private System.Collections.Generic.List<AgendaItem> GetAgendaItemsByType(AgendaItemType itemType = AgendaItemType.Unknown)
         {
             if (this._dataMeeting == null)
             {
@@ -2552,28 +2552,28 @@ namespace GARTARO.Data.CS.CreditorMeeting
             List<Question> questionList = new List<Question>();
             switch (itemType)
             {
-                case AgendaItemType.All:
+                case AgendaItemType.Unknown:
                     questionList.AddRange(questions.MainQuestions);
 
                     // AddNumber overwrites ListNumber on the shared Question objects of
                     // _dataMeeting with 1, 2, 3... So reading additional questions or suggestions
                     // changes the stored meeting data, and a later serialization writes those
                     // numbers back.
-                    AddNumber(questions.AdditionalQuestions, AgendaItemType.Additional);
+                    AddNumber(questions.AdditionalQuestions, AgendaItemType.AdditionalQuestions);
                     questionList.AddRange(questions.AdditionalQuestions);
 
-                    AddNumber(questions.Suggestions, AgendaItemType.General);
+                    AddNumber(questions.Suggestions, AgendaItemType.RequestQuestion);
                     questionList.AddRange(questions.Suggestions);
                     break;
-                case AgendaItemType.Primary:
+                case AgendaItemType.MainQuestion:
                     questionList.AddRange(questions.MainQuestions);
                     break;
-                case AgendaItemType.Additional:
-                    AddNumber(questions.AdditionalQuestions, AgendaItemType.Additional);
+                case AgendaItemType.AdditionalQuestions:
+                    AddNumber(questions.AdditionalQuestions, AgendaItemType.AdditionalQuestions);
                     questionList.AddRange(questions.AdditionalQuestions);
                     break;
-                case AgendaItemType.General:
-                    AddNumber(questions.Suggestions, AgendaItemType.General);
+                case AgendaItemType.RequestQuestion:
+                    AddNumber(questions.Suggestions, AgendaItemType.RequestQuestion);
                     questionList.AddRange(questions.Suggestions);
                     break;
             }
@@ -2637,9 +2637,9 @@ namespace GARTARO.Data.CS.CreditorMeeting
         /// Only Additional and General lists are renumbered. Any other type leaves ListNumber
         /// untouched.
         /// </summary>
-        private void AddNumber(Question[] questions, AgendaItemType itemType = AgendaItemType.All)
+        private void AddNumber(Question[] questions, AgendaItemType itemType = AgendaItemType.Unknown)
         {
-            if (itemType == AgendaItemType.Additional || itemType == AgendaItemType.General)
+            if (itemType == AgendaItemType.AdditionalQuestions || itemType == AgendaItemType.RequestQuestion)
             {
                 int i = 1;
                 foreach (var m in questions)
@@ -2796,8 +2796,8 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
             switch (type)
             {
-                case AssemblyType.Meeting:
-                case AssemblyType.MeetingOfFinProposals:
+                case AssemblyType.Creditors:
+                case AssemblyType.BuilderCreditors:
                     // The link is changed only when it points to the meeting being removed. Both
                     // Meeting and MeetingOfFinProposals use the same assembly_id column, and only
                     // that branch also copies the date.
@@ -2817,7 +2817,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     }
 
                     break;
-                case AssemblyType.MeetingOnCommComposition:
+                case AssemblyType.Committee:
 
                     if (row.comm_assembly_id.Equals(assemblyId))
                     {
@@ -2834,7 +2834,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     }
 
                     break;
-                case AssemblyType.MeetingOnWorkers:
+                case AssemblyType.Workers:
 
                     if (row.worker_assembly_id.Equals(assemblyId))
                     {
@@ -2850,7 +2850,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                         ManagerProcedureBO.Update(dSet);
                     }
                     break;
-                case AssemblyType.MeetingBuilders:
+                case AssemblyType.Builders:
                     if (row.builder_assembly_id.Equals(assemblyId))
                     {
                         if (ds.Assembly.Count > 0)

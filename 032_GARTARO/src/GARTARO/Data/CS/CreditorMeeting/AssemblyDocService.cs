@@ -39,11 +39,11 @@ namespace GARTARO.Data.CS.CreditorMeeting
             DeptorDS dsDeptor = DeptorBO.GetById(dsManagerProcedure.ManagerProcedure[0].deptor_id);
             if (DeptorBO.IsBuilder(dsDeptor.Deptor[0]))
             {
-                dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.ForCreditorsBuilder);
+                dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.BuilderCreditors);
             }
             else
             {
-                dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.ForCreditors);
+                dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.Creditors);
             }
 
             Guid assemblyId = Guid.Empty;
@@ -65,8 +65,8 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 AssemblyAdapter assembly = new AssemblyAdapter(assemblyId);
                 AssemblyBO.AgendaItem[] agendaItems = assembly.GetAgendaItems();
                 // Committee and shared-construction meetings always report zero here.
-                if (assembly.Type != AssemblyType.ForCommittee
-                    && assembly.Type != AssemblyType.ForParticipatingShareDevelopment)
+                if (assembly.Type != AssemblyType.Committee
+                    && assembly.Type != AssemblyType.Builders)
                 {
                     // Only the first agenda item decides whether secured-creditor votes are
                     // counted. Whether it is set on later items has no effect here.
@@ -157,7 +157,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                             str.Append("-");
                         }
 
-                        if (assemblyType == AssemblyType.ForParticipatingShareDevelopment &&
+                        if (assemblyType == AssemblyType.Builders &&
                             !DBCommon.ProcedureForPhysical(dsManagerProcedure.ManagerProcedure[0].procedure_id) &&
                             assembly.датаПубликацииОбъявления != null)
                         {
@@ -216,7 +216,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                                 str.Append(assembly.ОсновныеВопросы.Count);
                                 str.Append("\">");
 
-                                if (assemblyType == AssemblyType.ForCommittee)
+                                if (assemblyType == AssemblyType.Committee)
                                 {
                                     str.Append("Заседание не состоялось по причине отсутствия кворума");
                                 }
@@ -332,22 +332,22 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 // completed meetings only.
                 if (isNewReportAU)
                 {
-                    dsAssembly = AssemblyBO.GetFirstDoneOrIncompleteAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.ForCreditorsBuilder);
+                    dsAssembly = AssemblyBO.GetFirstDoneOrIncompleteAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.BuilderCreditors);
                 }
                 else
                 {
-                    dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.ForCreditorsBuilder);
+                    dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.BuilderCreditors);
                 }
             }
             else
             {
                 if (isNewReportAU)
                 {
-                    dsAssembly = AssemblyBO.GetFirstDoneOrIncompleteAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.ForCreditors);
+                    dsAssembly = AssemblyBO.GetFirstDoneOrIncompleteAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.Creditors);
                 }
                 else
                 {
-                    dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.ForCreditors);
+                    dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.Creditors);
                 }
             }
 
@@ -364,8 +364,8 @@ namespace GARTARO.Data.CS.CreditorMeeting
             if (!assemblyId.Equals(Guid.Empty))
             {
                 AssemblyAdapter assembly = new AssemblyAdapter(assemblyId);
-                if (assembly.Type != AssemblyType.ForCommittee
-                    && assembly.Type != AssemblyType.ForParticipatingShareDevelopment)
+                if (assembly.Type != AssemblyType.Committee
+                    && assembly.Type != AssemblyType.Builders)
                 {
                     count = assembly.AssemblyParticipantList.Count(_ => _.Registred);
                 }
@@ -391,22 +391,22 @@ namespace GARTARO.Data.CS.CreditorMeeting
             {
                 if (isNewReportAU)
                 {
-                    dsAssembly = AssemblyBO.GetFirstDoneOrIncompleteAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.ForCreditorsBuilder);
+                    dsAssembly = AssemblyBO.GetFirstDoneOrIncompleteAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.BuilderCreditors);
                 }
                 else
                 {
-                    dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.ForCreditorsBuilder);
+                    dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.BuilderCreditors);
                 }
             }
             else
             {
                 if (isNewReportAU)
                 {
-                    dsAssembly = AssemblyBO.GetFirstDoneOrIncompleteAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.ForCreditors);
+                    dsAssembly = AssemblyBO.GetFirstDoneOrIncompleteAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.Creditors);
                 }
                 else
                 {
-                    dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.ForCreditors);
+                    dsAssembly = AssemblyBO.GetFirstDoneAssembly(dsManagerProcedure.ManagerProcedure[0].manproc_id, AssemblyType.Creditors);
                 }
             }
                         
@@ -883,7 +883,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             DeptorDS.DeptorRow deptorRow = DeptorBO.GetById(deptorID).Deptor[0];
 
             string managerTitle = ManagerTitleController.GetTitle(
-                ManagerProcedureBO.GetByManProcId(manProcID).ManagerProcedure[0], Padezh.ИменительныйПадеж, true, true, true);
+                ManagerProcedureBO.GetByManProcId(manProcID).ManagerProcedure[0], Padezh.Nominative, true, true, true);
 
             foreach (AgendaItem item in assembly.ОсновныеВопросы)
             {
@@ -918,7 +918,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                             && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)))
                         {
                             reportText = managerTitle + " ознакомил присутствующих с отчетом о своей деятельности и о ходе проведения процедуры реструктуризации долгов в отношении " +
-                                ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.РодительныйПадеж, deptorRow.sex == false)
+                                ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Genitive, deptorRow.sex == false)
                                 + " и приложенными к нему материалами. ";
                         }
                         else
@@ -926,17 +926,17 @@ namespace GARTARO.Data.CS.CreditorMeeting
                             && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)))
                         {
                             reportText = managerTitle + " ознакомил присутствующих с отчетом о своей деятельности и о ходе проведения процедуры реализации имущества в отношении " +
-                                ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.РодительныйПадеж, deptorRow.sex == false)
+                                ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Genitive, deptorRow.sex == false)
                                 + " и приложенными к нему материалами. ";
                         }
                         else
                         if (item.названиеВопроса.StartsWith("Отчет финансового управляющего")
-                            && assemblyType == AssemblyType.ForCreditors
+                            && assemblyType == AssemblyType.Creditors
                                 && !assembly.IsAbsentee
                             && procedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)))
                         {
                             reportText = "Финансовый управляющий ознакомил присутствующих с отчетом о своей деятельности и о ходе проведения процедуры реализации имущества в отношении " +
-                                ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.РодительныйПадеж, deptorRow.sex == false)
+                                ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Genitive, deptorRow.sex == false)
                                 + " и приложенными к нему материалами. ";
                         }
 
@@ -983,16 +983,16 @@ namespace GARTARO.Data.CS.CreditorMeeting
                         // and the decision.
                         switch (item.типБюллетеня)
                         {
-                            case BulletinTypes.Фиксированный:
+                            case BulletinTypes.Bulletin1:
                                 AppendCommitmentsForPercentageCountingFixedBulletinTypeIntoXml(item, assemblyType, ref output);
                                 break;
-                            case BulletinTypes.Голосовой:
+                            case BulletinTypes.Bulletin2:
                                 AppendCommitmentsForPercentageCountingVariableBulletinTypeIntoXml(item, assemblyType, ref output);
                                 break;
-                            case BulletinTypes.Голосовой_Количественный:
+                            case BulletinTypes.Bulletin3:
                                 AppendCommitmentsForCommittees(item, ref output);
                                 break;
-                            case BulletinTypes.Количественный:
+                            case BulletinTypes.Bulletin4:
                                 AppendCommitmentsForVoteCandidatesInCommittee(item, ref output);
                                 break;
                         }
@@ -1066,16 +1066,16 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                         switch (item.типБюллетеня)
                         {
-                            case BulletinTypes.Фиксированный:
+                            case BulletinTypes.Bulletin1:
                                 AppendCommitmentsForPercentageCountingFixedBulletinTypeIntoXml(item, assemblyType, ref output);
                                 break;
-                            case BulletinTypes.Голосовой:
+                            case BulletinTypes.Bulletin2:
                                 AppendCommitmentsForPercentageCountingVariableBulletinTypeIntoXml(item, assemblyType, ref output);
                                 break;
-                            case BulletinTypes.Голосовой_Количественный:
+                            case BulletinTypes.Bulletin3:
                                 AppendCommitmentsForCommittees(item, ref output);
                                 break;
-                            case BulletinTypes.Количественный:
+                            case BulletinTypes.Bulletin4:
                                 AppendCommitmentsForVoteCandidatesInCommittee(item, ref output);
                                 break;
                         }
@@ -1138,13 +1138,13 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                     switch (item.типБюллетеня)
                     {
-                        case BulletinTypes.Фиксированный:
+                        case BulletinTypes.Bulletin1:
                             // Worker meetings support only these two bulletin types. Other types
                             // print nothing between "Голосовали" and the invalid ballots.
                             AppendCommitmentsForPercentageCountingFixedBulletinTypeIntoXml(item, assemblyType,
                                 assembly.IsAbsentee, assembly.КоличествоРаботников, assembly.КоличествоЗарегистрированных, ref output);
                             break;
-                        case BulletinTypes.Голосовой:
+                        case BulletinTypes.Bulletin2:
                             AppendCommitmentsForPercentageCountingVariableBulletinTypeIntoXml(item, assemblyType,
                                 assembly.IsAbsentee, assembly.КоличествоРаботников, assembly.КоличествоЗарегистрированных, ref output);
                             break;
@@ -1219,7 +1219,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 {
                     if (item.ЗначениеОтвета == "yes")
                     {
-                        if (assemblyType == AssemblyType.ForCommittee)
+                        if (assemblyType == AssemblyType.Committee)
                         {
                             output.Append(string.Format("«ЗА»&#xA0;— {0}", item.КоличествоГолосов));
                             // Russian plural endings are chosen by comparing the exact string, not
@@ -1264,7 +1264,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     }
                     if (item.ЗначениеОтвета == "no")
                     {
-                        if (assemblyType == AssemblyType.ForCommittee)
+                        if (assemblyType == AssemblyType.Committee)
                         {
                             output.Append(string.Format("«ПРОТИВ»&#xA0;— {0}", item.КоличествоГолосов));
                             if (item.КоличествоГолосов == "1")
@@ -1299,7 +1299,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     }
                     if (item.ЗначениеОтвета == "absent")
                     {
-                        if (assemblyType == AssemblyType.ForCommittee)
+                        if (assemblyType == AssemblyType.Committee)
                         {
                             output.Append(string.Format("«ВОЗДЕРЖАЛИСЬ»&#xA0;— {0}", item.КоличествоГолосов));
                             if (item.КоличествоГолосов == "1")
@@ -1337,7 +1337,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             }
             else
             {
-                if (assemblyType == AssemblyType.ForCommittee)
+                if (assemblyType == AssemblyType.Committee)
                 {
                     // Without results, blank lines are printed so the form can be filled in by
                     // hand.
@@ -1381,7 +1381,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 foreach (VoteResult item in agendaItem.ВариантыГолосования)
                 {
                     output.Append("<tr>");
-                    if (assemblyType == AssemblyType.ForCommittee)
+                    if (assemblyType == AssemblyType.Committee)
                     {
                         output.Append(string.Format("<td align=\"center\">{0}</td><td>&#xA0;{1}</td><td>&#xA0;{2} ",
                             counter.ToString(),
@@ -1802,7 +1802,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                     AppendCommitmentsForPercentageCountingFixedBulletinTypeIntoXml(item, assemblyType, ref output);
 
-                    AppendCountNotValidBulletinsIntoXml(output, item, assembly, BulletinTypes.Фиксированный);
+                    AppendCountNotValidBulletinsIntoXml(output, item, assembly, BulletinTypes.Bulletin1);
 
                     output.Append("<b>Решили: ")
                         .Append(item.принятоеРешение)
@@ -1878,16 +1878,16 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                             switch (item.типБюллетеня)
                             {
-                                case BulletinTypes.Фиксированный:
+                                case BulletinTypes.Bulletin1:
                                     AppendCommitmentsForPercentageCountingFixedBulletinTypeIntoXml(item, assemblyType, ref output);
                                     break;
-                                case BulletinTypes.Голосовой:
+                                case BulletinTypes.Bulletin2:
                                     AppendCommitmentsForPercentageCountingVariableBulletinTypeIntoXml(item, assemblyType, ref output);
                                     break;
-                                case BulletinTypes.Голосовой_Количественный:
+                                case BulletinTypes.Bulletin3:
                                     AppendCommitmentsForCommittees(item, ref output);
                                     break;
-                                case BulletinTypes.Количественный:
+                                case BulletinTypes.Bulletin4:
                                     AppendCommitmentsForVoteCandidatesInCommittee(item, ref output);
                                     break;
                             }
@@ -1941,7 +1941,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     AppendCommitmentsForPercentageCountingFixedBulletinTypeIntoXml(item, assemblyType,
                                         assembly.IsAbsentee, assembly.КоличествоРаботников, assembly.КоличествоЗарегистрированных, ref output);
 
-                    AppendCountNotValidBulletinsIntoXml(output, item, assembly, BulletinTypes.Фиксированный);
+                    AppendCountNotValidBulletinsIntoXml(output, item, assembly, BulletinTypes.Bulletin1);
 
                     output.Append("<b>Решили: ")
                         .Append(item.принятоеРешение)
@@ -2000,11 +2000,11 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                         switch (item.типБюллетеня)
                         {
-                            case BulletinTypes.Фиксированный:
+                            case BulletinTypes.Bulletin1:
                                 AppendCommitmentsForPercentageCountingFixedBulletinTypeIntoXml(item, assemblyType,
                                     assembly.IsAbsentee, assembly.КоличествоРаботников, assembly.КоличествоЗарегистрированных, ref output);
                                 break;
-                            case BulletinTypes.Голосовой:
+                            case BulletinTypes.Bulletin2:
                                 AppendCommitmentsForPercentageCountingVariableBulletinTypeIntoXml(item, assemblyType,
                                     assembly.IsAbsentee, assembly.КоличествоРаботников, assembly.КоличествоЗарегистрированных, ref output);
                                 break;
@@ -2036,7 +2036,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             int count = 0;
             decimal notValidBulletinsVotesSum = 0;
             decimal notValidBulletinsVotesSumPercent = 0;
-            if (bulletinType == BulletinTypes.Количественный)
+            if (bulletinType == BulletinTypes.Bulletin4)
             {
                 if (agendaItem.ГолосованиеПоВопросу != null)
                 {
@@ -2062,7 +2062,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     {
                         // A fixed ballot is invalid when its answer is "discard". Other types rely
                         // on the explicit flag, where null means valid.
-                        bool isBulletinNotValid = bulletinType == BulletinTypes.Фиксированный
+                        bool isBulletinNotValid = bulletinType == BulletinTypes.Bulletin1
                             ? (item.VoteQuestion != null && item.VoteQuestion == "discard")
                             : (item.IsBulletinNotValid ?? false);
                         if (isBulletinNotValid)
@@ -2070,8 +2070,8 @@ namespace GARTARO.Data.CS.CreditorMeeting
                             count++;
                             // Committee and shared-construction meetings count invalid ballots
                             // without summing votes, because those meetings vote per head.
-                            if (AssemblyBO.GetAssemblyType(assembly.AssemblyID) != AssemblyType.ForCommittee 
-                                && AssemblyBO.GetAssemblyType(assembly.AssemblyID) != AssemblyType.ForParticipatingShareDevelopment)
+                            if (AssemblyBO.GetAssemblyType(assembly.AssemblyID) != AssemblyType.Committee 
+                                && AssemblyBO.GetAssemblyType(assembly.AssemblyID) != AssemblyType.Builders)
                             {
                                 AppendGetTotalValueFromAssembly(assembly, agendaItem, item.Id.ToString(), ref notValidBulletinsVotesSum, ref notValidBulletinsVotesSumPercent);
                             }
@@ -2088,8 +2088,8 @@ namespace GARTARO.Data.CS.CreditorMeeting
             {
                 string text = "<p>";
                 string voteType = GetVT(assembly.Type, agendaItem.типРасчетаГолосов);
-                if (AssemblyBO.GetAssemblyType(assembly.AssemblyID) != AssemblyType.ForCommittee 
-                    && AssemblyBO.GetAssemblyType(assembly.AssemblyID) != AssemblyType.ForParticipatingShareDevelopment)
+                if (AssemblyBO.GetAssemblyType(assembly.AssemblyID) != AssemblyType.Committee 
+                    && AssemblyBO.GetAssemblyType(assembly.AssemblyID) != AssemblyType.Builders)
                 {
                     // The Russian word form is chosen from the last digit only. So 11 to 14 are
                     // declined like 1 to 4, for example "11 бюллетень".
@@ -2141,7 +2141,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             // Shared-construction meetings in a bankruptcy case use a register of construction
             // participants and also allow the three-quarters rule. Other meetings know only
             // present and register bases.
-            if (assemblyType == AssemblyType.ForParticipatingShareDevelopmentInBankruptcyCase)
+            if (assemblyType == AssemblyType.Builders)
             {
                 if (calcType == "От числа присутствующих на собрании")
                 {
@@ -2180,7 +2180,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
         private string GetCPTR(AssemblyType assemblyType, string calcType, bool isWithSecuredCreditorVotes)
         {
             string voteType = string.Empty;
-            if (assemblyType == AssemblyType.ForParticipatingShareDevelopmentInBankruptcyCase)
+            if (assemblyType == AssemblyType.Builders)
             {
                 if (calcType == "От числа присутствующих на собрании")
                 {
@@ -2199,7 +2199,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             {
                 // A committee decides by a majority of its members, so the calculation type is
                 // ignored.
-                if (assemblyType == AssemblyType.ForCommittee)
+                if (assemblyType == AssemblyType.Committee)
                 {
                     voteType = "Решения принимаются большинством голосов от общего количества членов комитета кредиторов";
                 }
@@ -2337,7 +2337,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             AssemblyAdapter assembly = new AssemblyAdapter(assemblyID);
             XmlNode mddocument = doc.AppendChild(doc.CreateElement("Bulletin"));
             XmlNode showHeaderContent = mddocument.AppendChild(doc.CreateElement("ShowPercents"));
-            showHeaderContent.InnerText = Settings.Instance.AShowCreditorPercentsInBulletins.ToString();
+            showHeaderContent.InnerText = OBVEVO.Common.Settings.Instance.AShowCreditorPercentsInBulletins.ToString();
             if (printNumber > -1)
             {
                 XmlNode pnNode = mddocument.AppendChild(doc.CreateElement("PrintNumber"));
@@ -2361,7 +2361,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 itemNode.AppendChild(doc.CreateElement("BulletinType")).InnerText = BulletinTypesHelper.BulletinCode(item.типБюллетеня);
                 itemNode.AppendChild(doc.CreateElement("Number")).InnerText = string.IsNullOrEmpty(item.номерВсписке) ? issueCounter.ToString() : item.номерВсписке;
                 XmlNode variantsNode = itemNode.AppendChild(doc.CreateElement("Variants"));
-                if (item.типБюллетеня == BulletinTypes.Голосовой && item.ВариантыГолосования != null)
+                if (item.типБюллетеня == BulletinTypes.Bulletin2 && item.ВариантыГолосования != null)
                 {
                     foreach (VoteResult vote in item.ВариантыГолосования)
                     {
@@ -2387,7 +2387,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 // Applications are always marked as on the agenda, and they get the application
                 // bulletin code.
                 itemNode.AppendChild(doc.CreateElement("InAgenda")).InnerText = "True";
-                itemNode.AppendChild(doc.CreateElement("BulletinType")).InnerText = BulletinTypesHelper.BulletinCode(BulletinTypes.Заявка);
+                itemNode.AppendChild(doc.CreateElement("BulletinType")).InnerText = BulletinTypesHelper.BulletinCode(BulletinTypes.Bulletin9);
                 itemNode.AppendChild(doc.CreateElement("Number")).InnerText = string.IsNullOrEmpty(item.номерВсписке) ? counterApplications.ToString() : item.номерВсписке;
                 XmlNode variantsNode = itemNode.AppendChild(doc.CreateElement("Variants"));
                 itemNode.AppendChild(doc.CreateElement("IsPresentCalcPercent")).InnerText = (item.типРасчетаГолосов == isPresentCalcPercentStr).ToString();
@@ -2815,7 +2815,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             }
             AddXmlElement(output, xmldom, "date", assembly.AssemblyDate.ToString("«d» MMMM yyyy г."));
             AddXmlElement(output, xmldom, "time", assembly.AssemblyDate.ToString("HH часов mm минут"));
-            if (assembly.Type != AssemblyType.ForParticipatingShareDevelopment && !string.IsNullOrEmpty(assembly.AcquaintanceAddress.AddressString))
+            if (assembly.Type != AssemblyType.Builders && !string.IsNullOrEmpty(assembly.AcquaintanceAddress.AddressString))
             {
                 AddXmlElement(output, xmldom, "address_asq", GenerateValidXmlString(assembly.AcquaintanceAddress.AddressString));
             }
