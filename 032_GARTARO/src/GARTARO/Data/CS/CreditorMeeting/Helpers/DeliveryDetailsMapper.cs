@@ -3,8 +3,8 @@ using System.Text.RegularExpressions;
 using OBVEVO.Domain.CreditorMeetings.Delivery;
 using OBVEVO.Domain.CreditorMeetings.Document;
 using OBVEVO.Domain.Search;
-using OBVEVO.Data.AssemblyRepresentativeDS;
-using OBVEVO.Data.ManagerDS;
+using static OBVEVO.Data.AssemblyRepresentativeDS;
+using static OBVEVO.Data.ManagerDS;
 
 namespace GARTARO.Data.CS.CreditorMeeting.Helpers
 {
@@ -38,7 +38,7 @@ namespace GARTARO.Data.CS.CreditorMeeting.Helpers
                 ADDRESSLINE_TO = GetCorrespondenceAddress(contact),
 
                 // Тип получателя: Физическое или Юридическое лицо
-                RECIPIENT_TYPE = isNaturalPerson ? RecipientType.NATURAL : RecipientType.LEGAL,
+                RECIPIENT_TYPE = isNaturalPerson ? RecipientType.Individual : RecipientType.LegalEntity,
 
                 // ФИО получателя или наименование организации
                 RECIPIENT = contact.Title,
@@ -47,7 +47,7 @@ namespace GARTARO.Data.CS.CreditorMeeting.Helpers
                 LETTER_REG_NUMBER = null,
 
                 // Категория почтового отправления
-                MAILCATEGORY = MailCategory.ORDINARY,
+                MAILCATEGORY = MailCategory.Standard,
 
                 // Адрес возврата из данных управляющего
                 ADDRESSLINE_RETURN = manager.c_address,
@@ -106,7 +106,7 @@ namespace GARTARO.Data.CS.CreditorMeeting.Helpers
                 ADDRESSLINE_TO = RemovePostalCodeFromAddress(repr.address),
 
                 // Тип получателя: Физическое или Юридическое лицо
-                RECIPIENT_TYPE = RecipientType.NATURAL,
+                RECIPIENT_TYPE = RecipientType.Individual,
 
                 // ФИО получателя или наименование организации
                 RECIPIENT = repr.name,
@@ -115,7 +115,7 @@ namespace GARTARO.Data.CS.CreditorMeeting.Helpers
                 LETTER_REG_NUMBER = null,
 
                 // Категория почтового отправления
-                MAILCATEGORY = MailCategory.ORDINARY,
+                MAILCATEGORY = MailCategory.Standard,
 
                 // Адрес возврата из данных управляющего
                 ADDRESSLINE_RETURN = manager.c_address,
@@ -174,7 +174,7 @@ namespace GARTARO.Data.CS.CreditorMeeting.Helpers
                 ADDRESSLINE_TO = RemovePostalCodeFromAddress(member.Address),
 
                 // Тип получателя: Физическое или Юридическое лицо
-                RECIPIENT_TYPE = RecipientType.NATURAL,
+                RECIPIENT_TYPE = RecipientType.Individual,
 
                 // ФИО получателя или наименование организации
                 RECIPIENT = member.FullName,
@@ -183,7 +183,7 @@ namespace GARTARO.Data.CS.CreditorMeeting.Helpers
                 LETTER_REG_NUMBER = null,
 
                 // Категория почтового отправления
-                MAILCATEGORY = MailCategory.ORDINARY,
+                MAILCATEGORY = MailCategory.Standard,
 
                 // Адрес возврата из данных управляющего
                 ADDRESSLINE_RETURN = manager.c_address,
