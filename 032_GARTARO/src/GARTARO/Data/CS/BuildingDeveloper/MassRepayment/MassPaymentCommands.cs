@@ -1,4 +1,5 @@
 using GARTARO.Data.CS.BuildingDeveloper.MassRepayment.Common;
+using GARTARO.Data.CS.CourtContact.CourtSync.Common;
 using System.Windows.Forms;
 using System.Windows.Input;
 
