@@ -7,8 +7,6 @@ using Newtonsoft.Json;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using GARTARO.Data.CS.CreditorMeeting;
-using OBVEVO.Model.Assembly;
-using AgendaItem = OBVEVO.Model.Assembly.AgendaItem;
 using OBVEVO.Domain.CreditorMeetings;
 using OBVEVO.Domain.CreditorMeetings.Agenda;
 using OBVEVO.Domain.CreditorMeetings.Claim;
