@@ -1,5 +1,6 @@
 Imports GARTARO.CreditorMeetings.Core
 Imports GARTARO.Data.CS.CreditorMeeting
+Imports AssemblyAdapter = GARTARO.Data.CS.CreditorMeeting.AssemblyAdapter
 Imports Interop.Datamart
 Imports log4net
 Imports Newtonsoft.Json

@@ -14,6 +14,7 @@ Imports GARTARO.CreditorMeetings.Core
 Imports GARTARO.CreditorMeetings.Core.Interfaces
 Imports GARTARO.Data.CS
 Imports GARTARO.Data.CS.CreditorMeeting
+Imports AssemblyAdapter = GARTARO.Data.CS.CreditorMeeting.AssemblyAdapter
 
 Namespace ManagerProcedureForms
 Partial Public Class AssemblyController

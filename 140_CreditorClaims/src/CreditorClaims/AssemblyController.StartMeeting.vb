@@ -4,6 +4,7 @@ Imports GARTARO.AutomationEFRSB.Forms
 Imports GARTARO.AutomationEFRSB.Models
 Imports GARTARO.Data.CS
 Imports GARTARO.Data.CS.CreditorMeeting
+Imports AssemblyAdapter = GARTARO.Data.CS.CreditorMeeting.AssemblyAdapter
 Imports GARTARO.EFRSB.DB.Datasets
 Imports Interop.Datamart
 Imports Newtonsoft.Json

@@ -1,6 +1,7 @@
 Imports GARTARO.CreditorMeetings.Core
 Imports GARTARO.CreditorMeetings.Core.Interfaces
 Imports GARTARO.Data.CS.CreditorMeeting
+Imports AssemblyAdapter = GARTARO.Data.CS.CreditorMeeting.AssemblyAdapter
 Imports log4net
 Imports Newtonsoft.Json
 Imports OBVEVO.Analytics
