@@ -121,17 +121,6 @@ namespace OBVEVO.Model.Assembly
             get { return _assemblyRow.done; }
         }
 
-        public bool IsRepeatedMeeting
-        {
-            get { return _assemblyRow.is_repeated; }
-        }
-
-        /// <summary>The meeting's initiators as stored (MeetingInitiator[] in JSON); null when unset.</summary>
-        public string InitiatorsJson
-        {
-            get { return _assemblyRow.Isinitiators_infoNull() ? null : _assemblyRow.initiators_info; }
-        }
-
         public bool Incomplete
         {
             get { return _assemblyRow.incomplete; }
