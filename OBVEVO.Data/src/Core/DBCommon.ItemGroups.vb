@@ -175,6 +175,9 @@ Partial Module DBCommon
         ''' <summary>The property complex the citizen's property report files as real estate (117 PersonalPropertyData); no system row stands for it in the schema.</summary>
         <CodeAndDescription("PropertyComplex", "Имущественный комплекс")>
         PropertyComplex = 82
+        ''' <summary>The groups the financial analysis leaves out of the debtor's assets (032 InfoAboutTheFAConditionController); no system row stands for them in the schema.</summary>
+        CargoDDS = 83
+        InvestmensPropertyDDS = 84
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>

@@ -615,6 +615,9 @@ namespace Interop.Datamart
         DMStatisticSection_WO_ManReport_AttachedDocs,
         DMStatisticSection_WO_ManReport_AttachedDocumentDeleteAll,
         DMStatisticSection_WO_ManReport_AttachedDocumentUpload,
-        FormReportsRPP
+        FormReportsRPP,
+        // 032 GARTARO.Data.CS: the financial-analysis condition form, confirmed for a restructuring or another procedure
+        InfoAboutTheFACondition_RD,
+        InfoAboutTheFACondition_BK
     }
 }

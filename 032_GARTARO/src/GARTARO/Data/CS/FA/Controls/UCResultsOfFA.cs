@@ -34,7 +34,7 @@ namespace GARTARO.Data.CS.FA.Controls
         Результаты resValue = new Результаты();
 
         /// <summary>Тип процедуры</summary>
-        public Тип_процедуры тип_процедуры = Тип_процедуры.BankrutcyCase;
+        public Тип_процедуры тип_процедуры = Тип_процедуры.РД;
         
         /// <summary>
         /// Copies into the control's own instance, so later edits in the dialog do not touch the
@@ -108,11 +108,11 @@ namespace GARTARO.Data.CS.FA.Controls
             
 
             sb.AppendLine("1. Средств должника для покрытия судебных расходов и расходов на выплату вознаграждения АУ ");
-            sb.AppendLine(_1_4space + FAResultsHelper.GetEnumDes(res.средств, FAResultsHelper.Варианты_средств, Тип_процедуры.None).ToUpper());
+            sb.AppendLine(_1_4space + FAResultsHelper.GetEnumDes(res.средств, FAResultsHelper.Варианты_средств, Тип_процедуры.Неопределено).ToUpper());
             sb.AppendLine();
 
             sb.AppendLine("2. Восстановить платёжеспособность должника ");
-            sb.AppendLine(_1_4space + FAResultsHelper.GetEnumDes(res.восстановить, FAResultsHelper.Варианты_восстановить , Тип_процедуры.None).ToUpper());
+            sb.AppendLine(_1_4space + FAResultsHelper.GetEnumDes(res.восстановить, FAResultsHelper.Варианты_восстановить , Тип_процедуры.Неопределено).ToUpper());
             sb.AppendLine();
 
             sb.AppendLine("3. Целесообразно ходатайствовать перед арбитражным судом ");
@@ -122,8 +122,8 @@ namespace GARTARO.Data.CS.FA.Controls
             sb.AppendLine();
 
             sb.AppendLine("4. Источник покрытия судебных расходов ");
-            // With ИныеСредства the user's free text is shown instead of an option description.
-            sb.AppendLine(_1_4space + (res.источник == Источник.ИныеСредства ? res.другой_источник : FAResultsHelper.GetEnumDes(res.источник, FAResultsHelper.Варианты_источника,  Тип_процедуры.None)).ToUpper() ) ;
+            // With Не_средства_должника the user's free text is shown instead of an option description.
+            sb.AppendLine(_1_4space + (res.источник == Источник.Не_средства_должника ? res.другой_источник : FAResultsHelper.GetEnumDes(res.источник, FAResultsHelper.Варианты_источника,  Тип_процедуры.Неопределено)).ToUpper() ) ;
 
             return sb.ToString();
         }

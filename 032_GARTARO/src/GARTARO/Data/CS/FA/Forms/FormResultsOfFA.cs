@@ -15,7 +15,7 @@ namespace GARTARO.Data.CS.FA.Forms
         /// The debtor's name is appended to the title. When the name is null, only a trailing space
         /// is added.
         /// </summary>
-        public FormResultsOfFA(OBVEVO.Domain.FA.Тип_процедуры тип_процедуры = Тип_процедуры.Реструктуризация, string Наименование_должника = null)
+        public FormResultsOfFA(OBVEVO.Domain.FA.Тип_процедуры тип_процедуры = Тип_процедуры.РД, string Наименование_должника = null)
         {
             InitializeComponent();
 
@@ -35,15 +35,15 @@ namespace GARTARO.Data.CS.FA.Forms
             res.ходатайствовать = GetTo<OBVEVO.Domain.FA.Ходатайствовать>(comboBox_Ходатайствовать);
             res.источник = GetTo<OBVEVO.Domain.FA.Источник>(comboBox_Источник);
             res.другой_источник = textBox_Другой_источник.Text;
-            // With nothing selected, the target procedure falls back to Наблюдение.
+            // With nothing selected, the target procedure falls back to Н.
             var selected = (readable_to)comboBox_Ходатайствовать.SelectedItem;
-            res.перейти_к = selected == null ? Тип_процедуры.Наблюдение : selected.Procedure;
+            res.перейти_к = selected == null ? Тип_процедуры.Н : selected.Procedure;
         }
         public void LoadFrom(OBVEVO.Domain.FA.Результаты res)
         {
             SetTo(comboBox_Средств, res.средств);
             SetTo(comboBox_Востановить, res.восстановить);
-            // The procedure is passed as well because several petition entries share Перейти and
+            // The procedure is passed as well because several petition entries share О_переходе_к_процедуре and
             // differ only by procedure.
             SetTo(comboBox_Ходатайствовать, res.ходатайствовать,res.перейти_к);
             SetTo(comboBox_Источник, res.источник);
@@ -57,36 +57,36 @@ namespace GARTARO.Data.CS.FA.Forms
         /// </summary>
         internal static readonly readable<Средств>[] assetsItems = new readable<Средств>[]
         {
-            new readable<OBVEVO.Domain.FA.Средств>(Средств.Не_указано, "достаточно или недостаточно?" ),
+            new readable<OBVEVO.Domain.FA.Средств>(Средств.Неопределено, "достаточно или недостаточно?" ),
             new readable<OBVEVO.Domain.FA.Средств>(Средств.Достаточно, "достаточно"),
             new readable<OBVEVO.Domain.FA.Средств>(Средств.Недостаточно, "недостаточно"),
         };
         internal static readonly readable<Восстановить>[] recoveryItems = new readable<Восстановить>[]
         {
-            new readable<OBVEVO.Domain.FA.Восстановить>(Восстановить.Неуказано, "возможно или невозможно?"),
-            new readable<OBVEVO.Domain.FA.Восстановить>(Восстановить.Можно, "возможно"),
-            new readable<OBVEVO.Domain.FA.Восстановить>(Восстановить.Нельзя, "невозможно"),
+            new readable<OBVEVO.Domain.FA.Восстановить>(Восстановить.Неопределено, "возможно или невозможно?"),
+            new readable<OBVEVO.Domain.FA.Восстановить>(Восстановить.Возможно, "возможно"),
+            new readable<OBVEVO.Domain.FA.Восстановить>(Восстановить.Невозможно, "невозможно"),
         };
         internal static readonly readable<Источник>[] sourceItems = new readable<Источник>[]
         {
-            new readable<OBVEVO.Domain.FA.Источник>(Источник.Не_указано, "средства должника или другие?"),
-            new readable<OBVEVO.Domain.FA.Источник>(Источник.Из_средств_должника, "средства должника"),
-            new readable<OBVEVO.Domain.FA.Источник>(Источник.Не_из_средств_должника, "НЕ средства должника"),
+            new readable<OBVEVO.Domain.FA.Источник>(Источник.Неопределено, "средства должника или другие?"),
+            new readable<OBVEVO.Domain.FA.Источник>(Источник.Средства_должника, "средства должника"),
+            new readable<OBVEVO.Domain.FA.Источник>(Источник.Не_средства_должника, "НЕ средства должника"),
         };
         /// <summary>
-        /// The four Перейти entries are told apart only by the procedure type. The first four
-        /// entries carry Наблюдение as the procedure.
+        /// The four О_переходе_к_процедуре entries are told apart only by the procedure type. The first four
+        /// entries carry Н as the procedure.
         /// </summary>
         internal static readonly readable_to[] petitionItems = new readable_to[]
         {
-            new readable_to(Ходатайствовать.Не_указано, Тип_процедуры.Наблюдение, "о переходе к другой процедуре или завершении текущей?"),
-            new readable_to(Ходатайствовать.Нецелесообразно, Тип_процедуры.Наблюдение, "Нет, ходатайствавать о чём то нецелесообразно"),
-            new readable_to(Ходатайствовать.Продлить, Тип_процедуры.Наблюдение, "о продлении текущей процедуры"),
-            new readable_to(Ходатайствовать.Завершить, Тип_процедуры.Наблюдение, "о завершении процедуры"),
-            new readable_to(Ходатайствовать.Перейти, Тип_процедуры.Внешнее_управление, "о переходе к процедуре наблюдения"),
-            new readable_to(Ходатайствовать.Перейти, Тип_процедуры.Конкурсное_производство, "о признании должника банкротом и переходе к процедуре конкурсного производства"),
-            new readable_to(Ходатайствовать.Перейти, Тип_процедуры.Реструктуризация, "о переходе к процедуре реструктуризация долгов"),
-            new readable_to(Ходатайствовать.Перейти, Тип_процедуры.Реализация, "о признании гражданина банкротом и переходе к процедуре реализации имущества"),
+            new readable_to(Ходатайствовать.Неопределено, Тип_процедуры.Н, "о переходе к другой процедуре или завершении текущей?"),
+            new readable_to(Ходатайствовать.Нет, Тип_процедуры.Н, "Нет, ходатайствавать о чём то нецелесообразно"),
+            new readable_to(Ходатайствовать.О_продлении_текущей_процедуры, Тип_процедуры.Н, "о продлении текущей процедуры"),
+            new readable_to(Ходатайствовать.О_завершении_процедуры, Тип_процедуры.Н, "о завершении процедуры"),
+            new readable_to(Ходатайствовать.О_переходе_к_процедуре, Тип_процедуры.ВУ, "о переходе к процедуре наблюдения"),
+            new readable_to(Ходатайствовать.О_переходе_к_процедуре, Тип_процедуры.КП, "о признании должника банкротом и переходе к процедуре конкурсного производства"),
+            new readable_to(Ходатайствовать.О_переходе_к_процедуре, Тип_процедуры.РД, "о переходе к процедуре реструктуризация долгов"),
+            new readable_to(Ходатайствовать.О_переходе_к_процедуре, Тип_процедуры.РИ, "о признании гражданина банкротом и переходе к процедуре реализации имущества"),
         };
 
         /// <summary>
@@ -126,9 +126,9 @@ namespace GARTARO.Data.CS.FA.Forms
         private void button_По_умолчанию_Click(object sender, System.EventArgs e)
         {
             SetTo(comboBox_Средств, Средств.Достаточно);
-            SetTo(comboBox_Востановить, Восстановить.Нельзя);
-            SetTo(comboBox_Ходатайствовать, Ходатайствовать.Перейти,Результаты.Следующая_процедура(T));
-            SetTo(comboBox_Источник, Источник.Из_средств_должника);
+            SetTo(comboBox_Востановить, Восстановить.Невозможно);
+            SetTo(comboBox_Ходатайствовать, Ходатайствовать.О_переходе_к_процедуре,Результаты.Следующая_процедура(T));
+            SetTo(comboBox_Источник, Источник.Средства_должника);
         }
         #endregion
 

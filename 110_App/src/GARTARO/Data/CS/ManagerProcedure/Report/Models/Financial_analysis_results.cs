@@ -1,5 +1,5 @@
-using App.Data4;
-using Persistence;
+using GARTARO.Data.CS.FA.BO;
+using OBVEVO.Data;
 using OBVEVO.Domain.FA;
 using System;
 
@@ -45,7 +45,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Models
                     Источник_покрытия_расходов = null
                 }
             };
-            var рез = AnalysisResultsStore.LoadResults(DbConnectionManager.Connection, manproc_id);
+            var рез = Storage.ReadForManProcId(DB.g_Connection, manproc_id);
             // If nothing is saved for manproc_id, every text field is returned null.
             if (рез != null)
                 CopyFromTo(рез, рф);
