@@ -618,6 +618,10 @@ namespace Interop.Datamart
         FormReportsRPP,
         // 032 GARTARO.Data.CS: the financial-analysis condition form, confirmed for a restructuring or another procedure
         InfoAboutTheFACondition_RD,
-        InfoAboutTheFACondition_BK
+        InfoAboutTheFACondition_BK,
+        // 032 GARTARO.Data.CS: the EFRSB message form: its settings dialog, its preview, its additional-info text
+        DMEfrsbAnswerDlg,
+        DMEfrsbAnswerPreview,
+        DMEfrsbAnswerDlgAdditionalInfoTextBox
     }
 }

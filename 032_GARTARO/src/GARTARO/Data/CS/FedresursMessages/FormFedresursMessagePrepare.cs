@@ -65,7 +65,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
 
     private EfrsbMessageSettingsInfo _efrsbMessageSettingsInfo;
 
-    private readonly string _fedresursDetailLink = $"{Settings.Instance.FedresursLink}/MessageWindow.aspx?ID=";
+    private readonly string _fedresursDetailLink = $"{OBVEVO.Common.Settings.Instance.FedresursLink}/MessageWindow.aspx?ID=";
 
     private ManagerProcedureDS.ManagerProcedureRow GetManProcRow => _manProcRow;
 
@@ -142,7 +142,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
                 var mes = JsonConvert.DeserializeObject<List<MessageData>>(manProcRow.fedresurs_message_json)[0];
                 // The message type is forced to arbitralDecree whatever was stored, so older saved
                 // JSON with another type still opens as a court-decree notice.
-                MessageData.Message = new Message
+                MessageData.Message = new Model.Message
                 {
                     EditedText = mes.Message.EditedText,
                     IsPublished = mes.Message.IsPublished,
@@ -154,7 +154,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
             catch (Exception ex)
             {
                 _log.ErrorFormat("Ошибка при получении списка сообщений ЕФРСБ: {0}", ex);
-                MessageData.Message = new Message
+                MessageData.Message = new Model.Message
                 {
                     MessageType = "arbitralDecree"
                 };
@@ -162,7 +162,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
         }
         else
         {
-            MessageData.Message = new Message
+            MessageData.Message = new Model.Message
             {
                 EditedText = string.Empty,
                 MessageType = "arbitralDecree",
@@ -188,7 +188,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
         {
             ProcedureType = tempProcType
         };
-        MessageData.Debtor = new Debtor
+        MessageData.Debtor = new Model.Debtor
         {
             Title = string.Empty,
             TitleRodPadezh = string.Empty,
@@ -251,18 +251,18 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
         {
             case "РД":
                 var debtorFIODeclension = DebtorDeclension.GetNameDeclension(deptorRow);
-                MessageData.Debtor.TitleRodPadezh = DeclensionUtils.GetFullName(debtorFIODeclension, Padezh.Rp);
+                MessageData.Debtor.TitleRodPadezh = DeclensionUtils.GetFullName(debtorFIODeclension, Padezh.Genitive);
                 break;
             case "РИ":
             case "УД":
                 var applicantFIODeclension = DebtorDeclension.GetNameDeclension(deptorRow);
-                MessageData.Debtor.TitleRodPadezh = DeclensionUtils.GetFullName(applicantFIODeclension, Padezh.Rp);
+                MessageData.Debtor.TitleRodPadezh = DeclensionUtils.GetFullName(applicantFIODeclension, Padezh.Genitive);
                 break;
             default:
                 // For organisations the name is put into the genitive for both Title and
                 // TitleRodPadezh, so the two fields carry the same text here.
-                MessageData.Debtor.Title = deptorRow.IsnameNull() ? string.Empty : StringUtils.GetTextToPadezh(deptorRow.name, Padezh.Rp);
-                MessageData.Debtor.TitleRodPadezh = deptorRow.IsnameNull() ? string.Empty : StringUtils.GetTextToPadezh(deptorRow.name, Padezh.Rp);
+                MessageData.Debtor.Title = deptorRow.IsnameNull() ? string.Empty : DeclensionUtils.GetTextToPadezh(deptorRow.name, Padezh.Genitive);
+                MessageData.Debtor.TitleRodPadezh = deptorRow.IsnameNull() ? string.Empty : DeclensionUtils.GetTextToPadezh(deptorRow.name, Padezh.Genitive);
                 break;
         }
 
@@ -348,12 +348,12 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
         var firstName1 = managerRow.IsfirstnameNull() ? string.Empty : managerRow.firstname;
         var middleName1 = managerRow.IsmiddlenameNull() ? string.Empty : managerRow.middlename;
         MessageData.Manager.FullName = StringUtils.FullName(firstName1, middleName1, lastName1);
-        MessageData.Manager.Role = ManagerTitleController.GetTitle(manProcRow, Padezh.Tp, true, false, true);
+        MessageData.Manager.Role = ManagerTitleController.GetTitle(manProcRow, Padezh.Ablative, true, false, true);
         // Role ends up as the instrumental-case title plus "утвержден" and a gender ending, e.g.
         // "… утверждена " for a female manager; the trailing space separates it from the text the
         // page appends.
         MessageData.Manager.Role += " утвержден";
-        MessageData.Manager.RoleDP = ManagerTitleController.GetTitle(manProcRow, Padezh.Dp, false, false, true);
+        MessageData.Manager.RoleDP = ManagerTitleController.GetTitle(manProcRow, Padezh.Dative, false, false, true);
         if (!managerRow.sex)
         {
             MessageData.Manager.Role += "а ";
@@ -372,7 +372,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
 
         MessageData.ManagerSRO = new ManagerSRO
         {
-            Title = managerRow.IsmemberofNull() ? StringUtils.GetTextToPadezh(managerRow["memberof"].ToString(), Padezh.Rp) : ManagerBO.GetSroNameToPadezh(managerRow["memberof"].ToString(), Padezh.Rp),
+            Title = managerRow.IsmemberofNull() ? DeclensionUtils.GetTextToPadezh(managerRow["memberof"].ToString(), Padezh.Genitive) : ManagerBO.GetSroNameToPadezh(managerRow["memberof"].ToString(), Padezh.Genitive),
             Inn = managerRow.Issro_innNull() ? string.Empty : managerRow.sro_inn,
             Ogrn = managerRow.Issro_ogrnNull() ? string.Empty : managerRow.sro_ogrn,
             Address = managerRow.Issro_addressNull() ? string.Empty : managerRow.sro_address
@@ -383,21 +383,21 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
         {
             Title = contactRow.IslastnameNull() ? string.Empty : contactRow.lastname,
             AddressWithoutIndex = StringUtils.Address(string.Empty, contactRow.region1, contactRow.city, contactRow.a_address),
-            TitleRodPadezh = contactRow.IslastnameNull() ? string.Empty : StringUtils.GetTextToPadezh(contactRow.lastname, Padezh.Rp)
+            TitleRodPadezh = contactRow.IslastnameNull() ? string.Empty : DeclensionUtils.GetTextToPadezh(contactRow.lastname, Padezh.Genitive)
         };
         MessageData.BeginFoundation = new BeginFoundation
         {
-            FoundationType = (DBCommon.DocumentOnInproductionProcedure)manProcRow.beginFoundation,
+            FoundationType = (OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)manProcRow.beginFoundation,
             DocDate = manProcRow.procedure_start.ToShortDateString(),
             ResoluteDate = manProcRow.Isproc_start_resoluteNull() ? string.Empty : manProcRow.proc_start_resolute.ToShortDateString(),
-            CourtNameGenitive = string.IsNullOrEmpty(manProcRow.begin_foundation_court) ? string.Empty : StringUtils.GetTextToPadezh(manProcRow.begin_foundation_court, Padezh.Rp)
+            CourtNameGenitive = string.IsNullOrEmpty(manProcRow.begin_foundation_court) ? string.Empty : DeclensionUtils.GetTextToPadezh(manProcRow.begin_foundation_court, Padezh.Genitive)
         };
         MessageData.AssignFoundation = new AssignFoundation
         {
-            FoundationType = (DBCommon.DocumentOnInproductionProcedure)manProcRow.appointFoundation,
+            FoundationType = (OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure)manProcRow.appointFoundation,
             DocDate = manProcRow.Isassigned_manager_dateNull() ? string.Empty : manProcRow.assigned_manager_date.ToShortDateString(),
             ResoluteDate = manProcRow.Isassigned_manager_resoluteNull() ? string.Empty : manProcRow.assigned_manager_resolute.ToShortDateString(),
-            CourtNameGenitive = string.IsNullOrEmpty(manProcRow.appoint_foundation_court) ? string.Empty : StringUtils.GetTextToPadezh(manProcRow.appoint_foundation_court, Padezh.Rp)
+            CourtNameGenitive = string.IsNullOrEmpty(manProcRow.appoint_foundation_court) ? string.Empty : DeclensionUtils.GetTextToPadezh(manProcRow.appoint_foundation_court, Padezh.Genitive)
         };
         MessageData.RegistryClose = new RegistryClose
         {
@@ -543,7 +543,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
         try
         {
             StringBuilder linkKad = new StringBuilder();
-            linkKad.Append(Settings.Instance.ALinkArbitr);
+            linkKad.Append(OBVEVO.Common.Settings.Instance.ALinkArbitr);
             linkKad.Append("Card?number=");
             linkKad.Append(courtCaseNumber);
             WinAPIWrapper.ShellExecute(linkKad.ToString());
@@ -574,7 +574,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
     {
         try
         {
-            var messageData = JsonConvert.DeserializeObject<Message>(messageInfoJson);
+            var messageData = JsonConvert.DeserializeObject<Model.Message>(messageInfoJson);
             MessageData.Message = messageData;
             DialogResult = System.Windows.Forms.DialogResult.OK;
             Close();
@@ -605,7 +605,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
     public bool OpenMessageSetting()
     {
         var res = EfrsbMessageSettingsController.OpenFormWithSavingInDB(_manProcId, GetEfrsbMessageSettingsInfo, this);
-        _bridge.SendDatamartStatistic(DMStatisticSections.DMEfrsbAnswerDlg);
+        _bridge.SendDatamartStatistic(Interop.Datamart.DMStatisticSections.DMEfrsbAnswerDlg);
         if (res != null)
         {
             UpdateEfrsbMessageSettingsInfo(res);
@@ -617,10 +617,10 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
 
     public void ShowInfoAboutMessageEditedByUser()
     {
-        if (!Settings.Instance.DoNotShowEfrsbMessageSettingsInfo)
+        if (!OBVEVO.Common.Settings.Instance.DoNotShowEfrsbMessageSettingsInfo)
         {
             // Stores the checkbox answer so the hint is not shown again once the user ticks it.
-            Settings.Instance.DoNotShowEfrsbMessageSettingsInfo = MessageWithCheckBoxController.ShowInfoAboutEditMessageByUser(this);
+            OBVEVO.Common.Settings.Instance.DoNotShowEfrsbMessageSettingsInfo = MessageWithCheckBoxController.ShowInfoAboutEditMessageByUser(this);
         }
     }
 
@@ -662,7 +662,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
 
     public void OnChangeEditMode()
     {
-        _bridge.SendDatamartStatistic(DMStatisticSections.DMEfrsbAnswerPreview);
+        _bridge.SendDatamartStatistic(Interop.Datamart.DMStatisticSections.DMEfrsbAnswerPreview);
     }
 
     private BackgroundWorker _backgroundWorker;
@@ -744,7 +744,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
                                 break;
                             case "additionalInfoBySettings":
                                 stringResultArbitrManager = _bridge.OpenManagerProps(_manProcId, "ManagerAddressTab");
-                                _bridge.SendDatamartStatistic(DMStatisticSections.DMEfrsbAnswerDlgAdditionalInfoTextBox);
+                                _bridge.SendDatamartStatistic(Interop.Datamart.DMStatisticSections.DMEfrsbAnswerDlgAdditionalInfoTextBox);
                                 break;
                             default:
                                 stringResultArbitrManager = _bridge.OpenManagerProps(_manProcId);
