@@ -1,11 +1,11 @@
 using OBVEVO.Common;
 using OBVEVO.Data;
-using OBVEVO.Data.AccountDS;
+using static OBVEVO.Data.AccountDS;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.ContactDS;
-using OBVEVO.Data.CreditorRegistryDS;
-using OBVEVO.Data.DeptorAccountDS;
-using OBVEVO.Data.ManagerProcedureDS;
+using static OBVEVO.Data.ContactDS;
+using static OBVEVO.Data.CreditorRegistryDS;
+using static OBVEVO.Data.DeptorAccountDS;
+using static OBVEVO.Data.ManagerProcedureDS;
 using System;
 
 namespace GARTARO.Data.CS.Documents.ExportExcel

@@ -1,4 +1,4 @@
-using Excel;
+using Excel = Microsoft.Office.Interop.Excel;
 
 using static OBVEVO.Data.AccountDS;
 using OBVEVO.Data.BO;

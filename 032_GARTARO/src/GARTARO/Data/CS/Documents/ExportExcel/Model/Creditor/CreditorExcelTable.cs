@@ -1,7 +1,7 @@
 using System;
 using OBVEVO.Data.CS;
 using System.Collections.Generic;
-using OBVEVO.Data.ContactDS;
+using static OBVEVO.Data.ContactDS;
 using OBVEVO.Data.BO;
 using System.Linq;
 using System.Text;

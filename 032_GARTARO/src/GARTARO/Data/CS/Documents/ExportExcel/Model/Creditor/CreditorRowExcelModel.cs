@@ -34,6 +34,15 @@ namespace GARTARO.Data.CS.Documents.ExportExcel.Model.Creditor
         public CreditorRowExcelModel() { }
 
         /// <summary>
+        /// The creditors' table fills the sheet itself (its TableFilling), with the running number
+        /// and the texts it composes; here the row's own values stand in the columns' order.
+        /// </summary>
+        public object[] GetExcelRow()
+        {
+            return new object[] { null, Name, Number, DateIn, INN, OGRN, Birthday, PassportSeries + " " + PassportNumber, BankDetails, RegistrationAddres, MailAddres, Phone + " " + Email, Director };
+        }
+
+        /// <summary>
         /// Reads every column of the current record. Columns the switch does not list are ignored,
         /// so the query may return extra fields.
         /// </summary>

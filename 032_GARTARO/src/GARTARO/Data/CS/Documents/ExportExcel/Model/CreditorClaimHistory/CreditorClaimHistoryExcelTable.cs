@@ -1,9 +1,8 @@
 using GARTARO.Domain;
-using OBVEVO.Analytics.ClaimHistory;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.ContactDS;
-using OBVEVO.Data.CreditorRegistryDS;
+using static OBVEVO.Data.ContactDS;
+using static OBVEVO.Data.CreditorRegistryDS;
 using OBVEVO.Domain.Bank;
 using System;
 using System.Collections.Generic;
