@@ -3,7 +3,6 @@ using OBVEVO.Domain.ItemInfo;
 using System;
 using System.Linq;
 using System.Text;
-using AMA.FM;
 using OBVEVO.Data;
 using static OBVEVO.Data.ItemListDS;
 using static OBVEVO.Data.CreditorRegistryDS;
@@ -20,7 +19,6 @@ using static OBVEVO.Data.DBCommon;
 using OBVEVO.Common.CS.DataMap;
 using GARTARO.Domain.DebtorDebt;
 using GARTARO.Data.CS.ImportBankStatement.Model;
-using GARTARO.Data.CS.Repositories;
 using BankStatementImport;
 
 namespace GARTARO.Data.CS.ActionLog.Controllers

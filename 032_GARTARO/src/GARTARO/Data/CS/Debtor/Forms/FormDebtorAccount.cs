@@ -17,14 +17,10 @@ using OBVEVO.Domain.Search;
 using GARTARO.Domain.Debtor.BankAccount;
 using OBVEVO.Domain.Logs;
 using GARTARO.Data.CS.ActionLog.Controllers;
-using OBVEVO.WebForms.Models.BankAccountSearch;
 using gartaro.valvinia.rbnk;
 using Interop.Datamart;
-using GARTARO.Data.CS.Contact.Models;
-using OBVEVO.Common.Extensions;
 using GARTARO.Domain;
 using GARTARO.Data.CS.ImportBankStatement.Model;
-using GARTARO.Data.CS.Debtor.FilterGroup;
 
 
 namespace GARTARO.Data.CS.Debtor.Forms
@@ -96,12 +92,12 @@ namespace GARTARO.Data.CS.Debtor.Forms
         public event EventHandler<SaveDebtorAccountArgs> OnSaveDebtorAccount;
         public DebtorBankAccount DebtorBankAccount { get; set; }
         public bool StartFromBlockDebtorAccount { get; set; }
-        AccountTypeEnum[] _pickedAccountTypes = new[] {
-            AccountTypeEnum.Main,
-            AccountTypeEnum.Earnest,
-            AccountTypeEnum.RewardAU,
-            AccountTypeEnum.ClaimsRepayments,
-            AccountTypeEnum.ConfiscatedBuilding
+        DBCommon.AccountTypeEnum[] _pickedAccountTypes = new[] {
+            DBCommon.AccountTypeEnum.Main,
+            DBCommon.AccountTypeEnum.Earnest,
+            DBCommon.AccountTypeEnum.RewardAU,
+            DBCommon.AccountTypeEnum.ClaimsRepayments,
+            DBCommon.AccountTypeEnum.ConfiscatedBuilding
         };
         private FormDebtorAccount()
         {
@@ -447,14 +443,14 @@ namespace GARTARO.Data.CS.Debtor.Forms
                     int accountTypeID = -1;
                     if (int.TryParse(this.DebtorBankAccount.BankAccountPurpose, out accountTypeID))
                     {
-                        switch ((AccountTypeEnum)accountTypeID)
+                        switch ((DBCommon.AccountTypeEnum)accountTypeID)
                         {
-                            case AccountTypeEnum.Earnest:
+                            case DBCommon.AccountTypeEnum.Earnest:
                                 {
                                     _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountsSelectMakings);
                                 }
                                 break;
-                            case AccountTypeEnum.Pledge:
+                            case DBCommon.AccountTypeEnum.Pledge:
                                 {
                                     _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountsSelectMortgage);
                                     var mortgageDebtorAccount = this._deptorAccountDS.DeptorAccount.Where(d => d.account_type == 3);
@@ -467,12 +463,12 @@ namespace GARTARO.Data.CS.Debtor.Forms
                                     }
                                 }
                                 break;
-                            case AccountTypeEnum.ConfiscatedBuilding:
+                            case DBCommon.AccountTypeEnum.ConfiscatedBuilding:
                                 {
                                     _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountSelectedConfiscatedBuilding);
                                 }
                                 break;
-                            case AccountTypeEnum.RewardAU:
+                            case DBCommon.AccountTypeEnum.RewardAU:
                                 {
                                     // Statistics for these two purposes are sent only for a bank
                                     // with this INN.
@@ -482,7 +478,7 @@ namespace GARTARO.Data.CS.Debtor.Forms
                                     }
                                     break;
                                 }
-                            case AccountTypeEnum.ClaimsRepayments:
+                            case DBCommon.AccountTypeEnum.ClaimsRepayments:
                                 {
                                     if (this.DebtorBankAccount.Inn == "4401116480")
                                     {
@@ -559,16 +555,16 @@ namespace GARTARO.Data.CS.Debtor.Forms
                 return false;
             }
 
-            // Convert.ToInt32 gives 0 for a null purpose. Values outside AccountTypeEnum skip the
+            // Convert.ToInt32 gives 0 for a null purpose. Values outside DBCommon.AccountTypeEnum skip the
             // single-account-per-purpose rule.
             var account_type = Convert.ToInt32(model.BankAccountPurpose);
-            if (!Enum.IsDefined(typeof(AccountTypeEnum), account_type))
+            if (!Enum.IsDefined(typeof(DBCommon.AccountTypeEnum), account_type))
             {
                 return true;
             }
             // Only the purposes in _pickedAccountTypes may be held by one account at a time.
             // Mortgage is not listed, so several mortgage accounts are allowed.
-            if (_pickedAccountTypes.Contains((AccountTypeEnum)account_type) &&
+            if (_pickedAccountTypes.Contains((DBCommon.AccountTypeEnum)account_type) &&
                 _deptorAccountDS.DeptorAccount.OfType<DeptorAccountDS.DeptorAccountRow>().Any(it => it.account_type == account_type))
             {
                 string message = GetConfirmMessageAccountType(account_type);
@@ -612,23 +608,23 @@ namespace GARTARO.Data.CS.Debtor.Forms
         {
             switch (column_)
             {
-                case (int)AccountTypeEnum.Main:
+                case (int)DBCommon.AccountTypeEnum.Main:
                     return "Основным счетом должника назначен счет {0} в {1}.\n" +
                             "Вы уверены, что хотите назначить как основной счет {2} в {3}?";
-                case (int)AccountTypeEnum.Earnest:
+                case (int)DBCommon.AccountTypeEnum.Earnest:
                     return "Счетом для задатков назначен счет {0} в {1}.\n" +
                             "Назначить счёт для задатков {2} в {3}?";
-                case (int)AccountTypeEnum.Pledge:
+                case (int)DBCommon.AccountTypeEnum.Pledge:
                     return "Залоговым счетом должника назначен счет {0} в {1}.\n" +
                             "Вы уверены, что хотите назначить как залоговый счет {2} в {3}?";
-                case (int)AccountTypeEnum.RewardAU:
+                case (int)DBCommon.AccountTypeEnum.RewardAU:
                     return "Счетом для резервирования вознаграждения АУ уже назначен счет {0} в {1}. " +
                             "Вы уверены, что хотите назначить как счет для вознаграждения АУ {2} в {3}?";
-                case (int)AccountTypeEnum.ClaimsRepayments:
+                case (int)DBCommon.AccountTypeEnum.ClaimsRepayments:
                     return "Счетом для удовлетворения требований кредиторов уже назначен счет {0} в {1}. " +
                             "Вы уверены, что хотите назначить как счет для удовлетворения требований кредиторов {2} в {3}?";
                 //AMA-816
-                case (int)AccountTypeEnum.ConfiscatedBuilding:
+                case (int)DBCommon.AccountTypeEnum.ConfiscatedBuilding:
                     return "Счетом для распределения выручки от реализации единственного жилья уже назначен счет {0} в {1}.\n" +
                             "Назначить счет для распределения выручки от реализации единственного жилья {2} в {3}?";
                 default:

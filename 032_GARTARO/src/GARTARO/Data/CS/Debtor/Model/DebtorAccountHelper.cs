@@ -1,7 +1,6 @@
 using GARTARO.Data.CS.Debtor.Model.Serialization;
 using GARTARO.Domain.Debtor.BankAccount;
-using GARTARO.Domain.Debtor.DebtorEnvelopes;
-using GARTARO.Domain.Debtor.ReceivingPayments;
+using OBVEVO.Domain.Debtor.ReceivingPayments;
 using gartaro.valvinia.rbnk;
 using Newtonsoft.Json;
 using OBVEVO.Common;
@@ -100,7 +99,7 @@ namespace GARTARO.Data.CS.Debtor.Model
         /// </summary>
         public static void FindOrCreateNewBankContact(DebtorBankAccount debtorAccount)
         {
-            var contactDS = BO.ContactBO.ExistsByINNOGRN(debtorAccount.Inn, debtorAccount.Ogrn);
+            var contactDS = ContactBO.ExistsByINNOGRN(debtorAccount.Inn, debtorAccount.Ogrn);
           
 
             foreach (var contactRow in contactDS.Contact)
@@ -145,7 +144,7 @@ namespace GARTARO.Data.CS.Debtor.Model
             contactDS.Contact.AddContactRow(newContact);
 
             // The id returned by Create is kept rather than the Guid generated above.
-            debtorAccount.BankContactId = BO.ContactBO.Create(contactDS, null).ToString();
+            debtorAccount.BankContactId = ContactBO.Create(contactDS, null).ToString();
         }
 
         /// <summary>
@@ -154,7 +153,7 @@ namespace GARTARO.Data.CS.Debtor.Model
         /// </summary>
         public static void FindOrCreateDebtorBank(BankInfo bank, Guid? mainBankId = null)
         {
-            var contactDS = BO.ContactBO.GetByBIK(bank.BIK);
+            var contactDS = ContactBO.GetByBIK(bank.BIK);
 
             foreach (var contactRow in contactDS.Contact)
             {
@@ -168,12 +167,12 @@ namespace GARTARO.Data.CS.Debtor.Model
                     if (mainBankId != null && mainBankId != Guid.Empty)
                     {
                         contactRow.main_bank_id = mainBankId.Value;
-                        BO.ContactBO.Update(contactDS);
+                        ContactBO.Update(contactDS);
                     }
                     else
                     {
                         contactRow.main_bank_id = contactRow.contact_id;
-                        BO.ContactBO.Update(contactDS);
+                        ContactBO.Update(contactDS);
                     }
                     return;
                 }
@@ -218,7 +217,7 @@ namespace GARTARO.Data.CS.Debtor.Model
 
             contactDS.Contact.AddContactRow(newContact);
 
-            bank.ContactId = BO.ContactBO.Create(contactDS, null).ToString();
+            bank.ContactId = ContactBO.Create(contactDS, null).ToString();
         }
 
         /// <summary>
@@ -276,8 +275,8 @@ namespace GARTARO.Data.CS.Debtor.Model
                 OGRN = row.ogrn,
                 BIK = row.firstname,
                 KPP = row.kpp,
-                Address = StringUtils.Address(row.post_index, row.country, row.region1, row.city, row.a_address),
-                Addressf = StringUtils.Address(row.post_index2, row.country2, row.region2, row.city2, row.a_address2),
+                Address = StringUtils.Address(row.post_index, row.country, row.region1, row.city, row.a_address, false),
+                Addressf = StringUtils.Address(row.post_index2, row.country2, row.region2, row.city2, row.a_address2, false),
                 CorrespodentAccount = row.middlename,
                 Director = row.director
             };
@@ -332,7 +331,7 @@ namespace GARTARO.Data.CS.Debtor.Model
             }
 
             // Throws if the contact id is not a valid Guid.
-            ContactDS.ContactRow bankRow = BO.ContactBO.GetById(new Guid(account.BankContactId) ).Contact.FirstOrDefault();
+            ContactDS.ContactRow bankRow = ContactBO.GetById(new Guid(account.BankContactId) ).Contact.FirstOrDefault();
             if (bankRow == null)
             {
                 throw new ArgumentNullException("Контрагент-банк заданного счёта не найден!");
@@ -344,7 +343,7 @@ namespace GARTARO.Data.CS.Debtor.Model
                 debtorAccount.BranchBank = bankModel;
 
                 //ищем основной банк
-                bankRow = BO.ContactBO.GetById(bankRow.main_bank_id).Contact.FirstOrDefault();
+                bankRow = ContactBO.GetById(bankRow.main_bank_id).Contact.FirstOrDefault();
                 if (bankRow == null)
                 {
                     throw new ArgumentNullException("Контрагент-банк заданного счёта не найден!");
@@ -456,7 +455,7 @@ namespace GARTARO.Data.CS.Debtor.Model
             {
                 // The row is created from the dataset and filled before it is added, so it is
                 // added only once it is complete.
-                var app_row = BO.DeptorAccountBO.NewDeptorAccountRow(ds);
+                var app_row = DeptorAccountBO.NewDeptorAccountRow(ds);
                 FillByDebtorAccount(app_row, account, debtorId);
                 ds.DeptorAccount.AddDeptorAccountRow(app_row);
             }

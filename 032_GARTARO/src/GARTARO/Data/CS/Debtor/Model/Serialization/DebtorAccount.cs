@@ -44,8 +44,8 @@ namespace GARTARO.Data.CS.Debtor.Model.Serialization
         [JsonProperty("notes")]
         public string Notes { get; set; }
         [JsonProperty("mainBank")]
-        public Bank.BankInfo MainBank { get; set; }
+        public OBVEVO.Domain.Bank.BankInfo MainBank { get; set; }
         [JsonProperty("branchBank")]
-        public Bank.BankInfo BranchBank { get; set; }
+        public OBVEVO.Domain.Bank.BankInfo BranchBank { get; set; }
     }
 }
