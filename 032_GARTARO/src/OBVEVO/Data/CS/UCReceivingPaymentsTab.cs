@@ -1,10 +1,8 @@
 using Newtonsoft.Json;
 using OBVEVO.Data.BO;
 using OBVEVO.Domain.Bank;
-using OBVEVO.Domain.Debtor.Repository;
 using OBVEVO.Domain.Debtor.ReceivingPayments;
 using OBVEVO.Domain.Search;
-using OBVEVO.Domain.UserInterface;
 using OBVEVO.WebForms.Helpers;
 using OBVEVO.WebForms.Interfaces;
 using gartaro.valvinia.rbnk;
@@ -222,7 +220,7 @@ namespace OBVEVO.Data.CS
 	        var receiverName = string.Empty;
 	        switch ((TransferKindEnum)_deptorRow.transfer_living_wage_kind)
 	        {
-		        case TransferKindEnum.DebtorCommission:
+		        case TransferKindEnum.ThirdPerson:
 					// For a commission, the name comes from the linked contact. Family and
 					// sanatorium transfers use the debtor's own full name.
 					if (!_deptorRow.Isliving_wage_contact_idNull() && _deptorRow.living_wage_contact_id != Guid.Empty)
@@ -235,8 +233,8 @@ namespace OBVEVO.Data.CS
 				        }
 			        }
 			        break;
-		        case TransferKindEnum.DebtorFamilly:
-		        case TransferKindEnum.DebtorSanatoriums:
+		        case TransferKindEnum.CashForDebtor:
+		        case TransferKindEnum.PermissonFund:
 			        receiverName = _deptorRow.fullname ?? string.Empty;
 			        break;
 	        }
