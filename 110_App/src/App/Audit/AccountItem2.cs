@@ -1,21 +1,21 @@
-namespace App.Audit
+namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty.Models
 {
     /// <summary>
     /// Описание счета
     /// </summary>
-    public class AccountItem2
+    public class AccountInfoModel
     {
         /// <summary>
         /// Id счета
         /// </summary>
         [Newtonsoft.Json.JsonProperty("idAccount")]
-        public System.Guid IdAccount { get; set; }
+        public System.Guid Id { get; set; }
 
         /// <summary>
         /// Информация о счете
         /// </summary>
         [Newtonsoft.Json.JsonProperty("infoAccount")]
-        public string InfoAccount { get; set; }
+        public string Info { get; set; }
 
         /// <summary>
         /// Нужно ли создавать ипотеку

@@ -1,5 +1,6 @@
 namespace App.Audit
 {
+    using GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty.Models;
     using System;
     using System.Collections.Generic;
     using System.Windows.Forms;
@@ -27,7 +28,7 @@ namespace App.Audit
         /// <param name="quickDebit">Id Быстрое расходование</param>
         /// <param name="formOwner">Владелец формы</param>
         /// <returns>информация о результатах модального окна</returns>
-        public static PaymentOutcome ShowCollateralDialog(PaymentOutcome payGetInfo, Guid caseId, string emittentRepayShare, DateTime issuerAccount, IBankLookup currentUser, Guid winnersRegistry, Guid quickDebit, IWin32Window formOwner = null)
+        public static ForClaimPaidInfoModel ShowCollateralDialog(ForClaimPaidInfoModel payGetInfo, Guid caseId, string emittentRepayShare, DateTime issuerAccount, IBankLookup currentUser, Guid winnersRegistry, Guid quickDebit, IWin32Window formOwner = null)
         {
             // The arguments land in the PaidClaimsForm constructor by position. caseId becomes the
             // debtor, and the winners registry and quick-debit ids become systemDocs and
@@ -54,14 +55,14 @@ namespace App.Audit
         /// <param name="amount">Сумма к оплате</param>
         /// <param name="dtReportStart">Минимальная дата оплаты</param>
         /// <returns>информация о результатах модального окна</returns>
-        public static PaymentOutcome CreateOutcome(Guid caseId, decimal amount, DateTime dtReportStart)
+        public static ForClaimPaidInfoModel CreateOutcome(Guid caseId, decimal amount, DateTime dtReportStart)
         {
-            return new PaymentOutcome
+            return new ForClaimPaidInfoModel
             {
                 SumToPaid = amount,
                 MinDatePaid = dtReportStart,
                 DatePaid = DateTime.Now,
-                IsConfirmed = StringTable.cfc(),
+                IsComfirmed = StringTable.cfc(),
                 IsCreateRecordOutcome = false,
                 ListAccount = LoadAccounts(caseId),
                 SelectedAccountId = string.Empty
@@ -73,9 +74,9 @@ namespace App.Audit
         /// </summary>
         /// <param name="caseId">Id Дело кейса</param>
         /// <returns>список счетов</returns>
-        private static List<AccountItem2> LoadAccounts(Guid caseId)
+        private static List<AccountInfoModel> LoadAccounts(Guid caseId)
         {
-            var paymentDetails = new List<AccountItem2>();
+            var paymentDetails = new List<AccountInfoModel>();
             foreach (AccountSet.AccountEntry accountEntry in EntryRepository.LoadByFilter(caseId).A)
             {
                 // Only entries whose type code is 3 or 1 are listed. Code 3 is also what marks the
@@ -98,7 +99,7 @@ namespace App.Audit
                     accountInfo = contact.b;
                 }
 
-                AccountItem2 paymentWrite = CreateAccountItem(accountEntry, accountInfo);
+                AccountInfoModel paymentWrite = CreateAccountItem(accountEntry, accountInfo);
                 paymentDetails.Add(paymentWrite);
             }
 
@@ -111,17 +112,17 @@ namespace App.Audit
         /// <param name="tradeClaim">Запись счета</param>
         /// <param name="accountInfo">Информация о учетной записи</param>
         /// <returns>Описание счета</returns>
-        public static AccountItem2 CreateAccountItem(AccountSet.AccountEntry tradeClaim, string accountInfo)
+        public static AccountInfoModel CreateAccountItem(AccountSet.AccountEntry tradeClaim, string accountInfo)
         {
-            AccountItem2 paymentWrite = new AccountItem2()
+            AccountInfoModel paymentWrite = new AccountInfoModel()
             {
                 IsMortgage = tradeClaim.I == 3L, 
-                IdAccount = tradeClaim.A
+                Id = tradeClaim.A
             };
 
             // The shown text is built from the contact text, the entry's B field and one of two
             // resources chosen by IsMortgage. IsMortgage must therefore be set before this line.
-            paymentWrite.InfoAccount = string.Format(StringTable.CachedString710(), 
+            paymentWrite.Info = string.Format(StringTable.CachedString710(), 
                 accountInfo, tradeClaim.B,
                 paymentWrite.IsMortgage ? StringTable.cfd() : StringTable.cfD());
 

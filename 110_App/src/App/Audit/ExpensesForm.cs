@@ -1,5 +1,6 @@
 namespace App.Audit
 {
+    using GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty.Models;
     using System;
     using System.Collections.Generic;
     using System.ComponentModel;
@@ -138,7 +139,7 @@ namespace App.Audit
         {
             // The page's edited summary replaces _info completely. Closing with OK here skips the
             // confirmation step in OnFormClosing.
-            _info = JsonConvert.DeserializeObject<ClaimSummary>(payInfo);
+            _info = JsonConvert.DeserializeObject<InfoForClaimPaidModel>(payInfo);
             DialogResult = DialogResult.OK;
             Close();
         }
@@ -148,7 +149,7 @@ namespace App.Audit
         /// </summary>
         /// <returns>Складские претензии для выбора</returns>
         [System.Runtime.CompilerServices.SpecialName]
-        public List<ClaimItem> GetClaimList()
+        public List<ClaimInfoModel> GetClaimList()
         {
             return _info.ClaimList;
         }
@@ -158,7 +159,7 @@ namespace App.Audit
         /// </summary>
         /// <returns>Сведения о расходах</returns>
         [System.Runtime.CompilerServices.SpecialName]
-        public ClaimSummary GetSummary()
+        public InfoForClaimPaidModel GetSummary()
         {
             return _info;
         }
@@ -202,7 +203,7 @@ namespace App.Audit
         /// <summary>
         /// Объект
         /// </summary>
-        private ClaimSummary _info = new ClaimSummary();
+        private InfoForClaimPaidModel _info = new InfoForClaimPaidModel();
 
         /// <summary>
         /// Дефолтный главный конструктор
@@ -224,7 +225,7 @@ namespace App.Audit
         /// <param name="currentUser">текущий пользователь</param>
         /// <param name="registeredCase">Id дело регистрации</param>
         /// <param name="quickDebit">Id Быстрое расходование</param>
-        public ExpensesForm(Guid caseId, Guid winnersRegistry, ClaimSummary info, IRecordDialogService childForm, string emittentRepayShare, DateTime issuerAccount, IBankLookup currentUser, Guid registeredCase, Guid quickDebit)
+        public ExpensesForm(Guid caseId, Guid winnersRegistry, InfoForClaimPaidModel info, IRecordDialogService childForm, string emittentRepayShare, DateTime issuerAccount, IBankLookup currentUser, Guid registeredCase, Guid quickDebit)
             : this()
         {
             _caseId = caseId;
@@ -282,7 +283,7 @@ namespace App.Audit
             var paramResponse = new DocumentMeta(paramRequest.Identifier, paramRequest.Title, paramRequest.Path, string.Empty);
             try
             {
-                var tradeClaimItem = JsonConvert.DeserializeObject<ClaimItem>(paramRequest.Author);
+                var tradeClaimItem = JsonConvert.DeserializeObject<ClaimInfoModel>(paramRequest.Author);
                 string sErrorQCAddCollateralExpense = string.Empty;
                 ReportModel tradeClaimCreditor = null;
                 // DoWork runs on a pool thread. The record chooser is a UI dialog, so it is

@@ -1,9 +1,9 @@
-namespace App.Audit
+namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty.Models
 {
     /// <summary>
     /// Описание формы оплаты обеспечения
     /// </summary>
-    public class PaymentOutcome
+    public class ForClaimPaidInfoModel
     {
         /// <summary>
         /// Сумма к оплате либо сумма к списанию
@@ -29,7 +29,7 @@ namespace App.Audit
         /// Список счетов (должник и кредиторы)
         /// </summary>
         [Newtonsoft.Json.JsonProperty("listAccount")]
-        public System.Collections.Generic.List<AccountItem2> ListAccount { get; set; }
+        public System.Collections.Generic.List<AccountInfoModel> ListAccount { get; set; }
 
         /// <summary>
         /// Нужно ли создавать исходящий платеж
@@ -41,7 +41,7 @@ namespace App.Audit
         /// Подтверждено
         /// </summary>
         [Newtonsoft.Json.JsonProperty("isComfirmed")]
-        public string IsConfirmed { get; set; }
+        public string IsComfirmed { get; set; }
 
         /// <summary>
         /// Выбранный Id счета кредитора

@@ -9,6 +9,7 @@ using CreditorRegistry;
 using DataAccess;
 using DataSync;
 
+using GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty.Models;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -34,8 +35,8 @@ namespace App.Audit
         /// Shows the expenses dialog modally. Returns the edited summary only when the user
         /// confirms with OK, and null otherwise, so callers must treat null as "cancelled".
         /// </summary>
-        public static ClaimSummary ShowPostingDialog(Guid procedureId,
-            Guid creditorId, ClaimSummary summary, IRecordDialogService dialogService, string title,
+        public static InfoForClaimPaidModel ShowPostingDialog(Guid procedureId,
+            Guid creditorId, InfoForClaimPaidModel summary, IRecordDialogService dialogService, string title,
             DateTime date, IBankLookup bankLookup, Guid accountId, Guid recordId, IWin32Window owner = null)
         {
             using (ExpensesForm form = new ExpensesForm(procedureId, creditorId, summary, dialogService, title, date, bankLookup, accountId, recordId))
@@ -51,16 +52,16 @@ namespace App.Audit
         /// the already-paid sum come from separate per-owner queries, so each item costs three
         /// round trips.
         /// </summary>
-        public static IEnumerable<ClaimItem> LoadPostingLines(Guid procedureId)
+        public static IEnumerable<ClaimInfoModel> LoadPostingLines(Guid procedureId)
         {
-            List<ClaimItem> lines = new List<ClaimItem>();
+            List<ClaimInfoModel> lines = new List<ClaimInfoModel>();
 
             IEnumerable<ReportItem> items = RecordRepository2.FindAll(procedureId);
 
             foreach (ReportItem item in items)
             {
                 long count = RecordRepository2.CountByOwner(((EntityBase)item).GetEntityId());
-                ClaimItem line = ToPostingLine(item);
+                ClaimInfoModel line = ToPostingLine(item);
                 line.IsMultiCollaterals = count > 1L;
                 // This overwrites the HistPaid that ToPostingLine took from the item's total, so
                 // the figure shown is the sum recorded per owner.
@@ -75,15 +76,15 @@ namespace App.Audit
         /// Wraps the list in a new summary with both totals summed. An empty list gives zero
         /// totals. The list itself is stored, not copied.
         /// </summary>
-        public static ClaimSummary BuildTotals(List<ClaimItem> items)
+        public static InfoForClaimPaidModel BuildTotals(List<ClaimInfoModel> items)
         {
-            ClaimSummary summary = new ClaimSummary();
+            InfoForClaimPaidModel summary = new InfoForClaimPaidModel();
             decimal amount;
             amount = 0;
             decimal paid;
             paid = 0;
 
-            foreach (ClaimItem item in items)
+            foreach (ClaimInfoModel item in items)
             {
                 paid += item.HistPaid;
                 amount += item.Amount;
@@ -99,13 +100,13 @@ namespace App.Audit
         /// Recomputes the totals in place after lines were edited. Run it after any change to
         /// Amount or HistPaid, because the totals are not kept in sync automatically.
         /// </summary>
-        public static void RecalculateTotals(ClaimSummary summary)
+        public static void RecalculateTotals(InfoForClaimPaidModel summary)
         {
             decimal paid;
             paid = 0;
             decimal amount;
             amount = 0;
-            foreach (ClaimItem item in summary.ClaimList)
+            foreach (ClaimInfoModel item in summary.ClaimList)
             {
                 amount += item.Amount;
                 paid += item.HistPaid;
@@ -115,10 +116,10 @@ namespace App.Audit
             summary.TotalAmount = amount;
         }
 
-        public static ClaimItem ToPostingLine(ReportItem item)
+        public static ClaimInfoModel ToPostingLine(ReportItem item)
         {
             long count = RecordRepository2.CountByOwner(((EntityBase)item).GetEntityId());
-            return new ClaimItem
+            return new ClaimInfoModel
             {
                 Id = ((EntityBase)item).GetEntityId(),
                 Queue = item.GetEntityId(),
@@ -135,10 +136,10 @@ namespace App.Audit
         /// Maps a registry row to a posting line. Null columns become 0 or an empty string, so the
         /// code never reads a null typed column, which would throw.
         /// </summary>
-        public static ClaimItem JournalLineToPostingLine(CreditorRegistryDataSet.CreditorRegistryRow line)
+        public static ClaimInfoModel JournalLineToPostingLine(CreditorRegistryDataSet.CreditorRegistryRow line)
         {
             long count = RecordRepository2.CountByOwner(line.Identifier);
-            ClaimItem item = new ClaimItem
+            ClaimInfoModel item = new ClaimInfoModel
             {
                 Id = line.Identifier,
                 Queue = (line.IsColumn03Null() ? 0 : line.StatusCode),
@@ -158,7 +159,7 @@ namespace App.Audit
         /// logged and a dialog is shown, so callers never see the exception.
         /// </summary>
         public static void PostLines(Guid procedureId,
-            IEnumerable<ClaimItem> items, PaymentOutcome outcome, IWin32Window owner = null)
+            IEnumerable<ClaimInfoModel> items, ForClaimPaidInfoModel outcome, IWin32Window owner = null)
         {
             IDbTransaction transaction =
                 DbConnectionManager.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
@@ -208,7 +209,7 @@ namespace App.Audit
                     return;
                 }
 
-                foreach (ClaimItem item in items)
+                foreach (ClaimInfoModel item in items)
                 {
                     // Example: Amount 1000 and HistPaid 400 post a remainder of 600. A line that
                     // is already fully paid is skipped. A negative remainder is still posted.
@@ -280,7 +281,7 @@ namespace App.Audit
                     }
 
                     operation.K = item.Id;
-                    operation.L = outcome.IsConfirmed == StringTable.cfe();
+                    operation.L = outcome.IsComfirmed == StringTable.cfe();
                     operation.Date = datePaid;
                     operations.Transactions.A(operation);
 

@@ -1,9 +1,9 @@
-namespace App.Audit
+namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty.Models
 {
     /// <summary>
     /// Информация о претензии
     /// </summary>
-    public class ClaimItem
+    public class ClaimInfoModel
     {
         /// <summary>
         /// Id претензии
@@ -58,7 +58,7 @@ namespace App.Audit
     /// <summary>
     /// Модальное окно оплаты обеспечения
     /// </summary>
-    public class ClaimSummary
+    public class InfoForClaimPaidModel
     {
         /// <summary>
         /// Cумма к оплате
@@ -76,6 +76,6 @@ namespace App.Audit
         /// Лист кредитор/сумма/залог или обычные имущество
         /// </summary>
         [Newtonsoft.Json.JsonProperty("claimList")]
-        public System.Collections.Generic.List<ClaimItem> ClaimList { get; set; }
+        public System.Collections.Generic.List<ClaimInfoModel> ClaimList { get; set; }
     }
 }

@@ -1,5 +1,6 @@
 namespace App.DebtDialogs
 {
+    using GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty.Models;
     using System;
     using System.ComponentModel;
     using System.Linq;
@@ -55,7 +56,7 @@ namespace App.DebtDialogs
         /// <summary>
         /// информация о результатах модального окна
         /// </summary>
-        private PaymentOutcome _info;
+        private ForClaimPaidInfoModel _info;
 
         /// <summary>
         /// Контейнер компонентов
@@ -67,7 +68,7 @@ namespace App.DebtDialogs
         /// </summary>
         /// <returns>информация о результатах модального окна</returns>
         [System.Runtime.CompilerServices.SpecialName]
-        public new PaymentOutcome HookContextMenu()
+        public new ForClaimPaidInfoModel HookContextMenu()
         {
             // Returns the current result object. It is the constructor's input until ShowPage
             // replaces it with the page's payload, so callers read the page's edits only after an
@@ -82,7 +83,7 @@ namespace App.DebtDialogs
         public string SerializeOutcome()
         {
             // The page reads the state through this string, so the JSON property names on
-            // PaymentOutcome must stay in step with the page script.
+            // ForClaimPaidInfoModel must stay in step with the page script.
             return JsonConvert.SerializeObject(HookContextMenu());
         }
 
@@ -94,14 +95,14 @@ namespace App.DebtDialogs
         {
             // This replaces the whole result object, and nothing from the constructor's object is
             // kept. If the JSON is null or empty, _info becomes null and the next line throws.
-            _info = JsonConvert.DeserializeObject<PaymentOutcome>(paySuecure);
+            _info = JsonConvert.DeserializeObject<ForClaimPaidInfoModel>(paySuecure);
 
             // The message appears only when the page asked for an outgoing payment record. It
             // shows the sum and one of two texts, chosen by whether IsConfirmed equals the same
             // resource that CreateOutcome uses as its default.
             if (HookContextMenu().IsCreateRecordOutcome)
             {
-                MessageDisplay.ShowInformation(this, string.Format(StringTable.ExB(), HookContextMenu().SumToPaid, HookContextMenu().IsConfirmed == StringTable.cfc() ? StringTable.Exb() : StringTable.ao()));
+                MessageDisplay.ShowInformation(this, string.Format(StringTable.ExB(), HookContextMenu().SumToPaid, HookContextMenu().IsComfirmed == StringTable.cfc() ? StringTable.Exb() : StringTable.ao()));
             }
 
             // Setting DialogResult closes the modal dialog. CollateralHelper.ShowCollateralDialog
@@ -181,7 +182,7 @@ namespace App.DebtDialogs
         /// <param name="currentUser">работник выполняющий операцию</param>
         /// <param name="systemDocs">объект системы документооборота</param>
         /// <param name="creditorRegister">реестр кредитора</param>
-        public PaidClaimsForm(PaymentOutcome info, Guid debtor, string reqDoc, DateTime tradeClaim, IBankLookup currentUser, Guid systemDocs, Guid creditorRegister)
+        public PaidClaimsForm(ForClaimPaidInfoModel info, Guid debtor, string reqDoc, DateTime tradeClaim, IBankLookup currentUser, Guid systemDocs, Guid creditorRegister)
             : this()
         {
             _info = info;
