@@ -1,4 +1,5 @@
 using System;
+using GARTARO.Data.CS.ItemListCreditorClaim.BO;
 using GARTARO.Data.CS.ItemListCreditorClaim.Controllers;
 using OBVEVO.Data;
 using Xunit;
@@ -30,6 +31,27 @@ public class ItemListCreditorClaimTests : IClassFixture<SchemaDatabase>
             try
             {
                 Assert.True(ItemListCreditorClaimController.CheckAvailableForThisProcedure(own));
+            }
+            finally
+            {
+                DB.g_Connection = null;
+            }
+        }
+    }
+
+    [Fact]
+    public void A_pledged_item_is_linked_to_a_claim_counted_and_unlinked()
+    {
+        Guid claim = Guid.NewGuid(), item = Guid.NewGuid();
+        using (var conn = _db.Open())
+        {
+            DB.g_Connection = conn;
+            try
+            {
+                ItemListCreditorClaimBO.CreateNewLinkBetweenClaimAndItem(claim, item);
+                Assert.Equal(1, ItemListCreditorClaimBO.GetCountByClaimId(claim));
+                ItemListCreditorClaimBO.DeleteLinkBetweenClaimAndItem(claim, item);
+                Assert.Equal(0, ItemListCreditorClaimBO.GetCountByClaimId(claim));
             }
             finally
             {

@@ -149,7 +149,7 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
         /// </summary>
         private string GetOutcomeOnProcedure(AccountTransactionRow transactionRow, CreditorClaimRow creditorClaimRow)
         {
-            if (transactionRow.transaction_type == (int)AccountTransactionType.Income)
+            if (transactionRow.transaction_type == (int)GARTARO.Domain.AccountTransactionType.Income)
             {
                 // A null flag is treated the same as false.
                 if (transactionRow.Isis_outcome_on_procedureNull())
