@@ -615,6 +615,13 @@ namespace Interop.Datamart
         DMStatisticSection_WO_ManReport_AttachedDocs,
         DMStatisticSection_WO_ManReport_AttachedDocumentDeleteAll,
         DMStatisticSection_WO_ManReport_AttachedDocumentUpload,
-        FormReportsRPP
+        FormReportsRPP,
+        // 032 GARTARO.Data.CS: the financial-analysis condition form, confirmed for a restructuring or another procedure
+        InfoAboutTheFACondition_RD,
+        InfoAboutTheFACondition_BK,
+        // 032 GARTARO.Data.CS: the EFRSB message form: its settings dialog, its preview, its additional-info text
+        DMEfrsbAnswerDlg,
+        DMEfrsbAnswerPreview,
+        DMEfrsbAnswerDlgAdditionalInfoTextBox
     }
 }
