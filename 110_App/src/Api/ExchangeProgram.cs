@@ -61,7 +61,7 @@ namespace Api
         /// <summary>
         ///  Менеджер обмена.
         /// </summary>
-        private static ExchangeManager solver = null;
+        private static DataTransfer solver = null;
         /// <summary>
         ///  Поток мониторинга консольного ввода.
         /// </summary>
@@ -228,27 +228,27 @@ namespace Api
                     Position = users.User[0].position
                 });
             }
-            // Handlers are attached before StartSync so no message or completion event is missed.
-            ExchangeManager manager = new ExchangeManager(transferSettings.TransferSettings);
-            manager.IsAutomatic = true;
+            // Handlers are attached before StartDataTransfer so no message or completion event is missed.
+            DataTransfer manager = new DataTransfer(transferSettings.TransferSettings);
+            manager.IsStartFromDataTransferConsole = true;
             // Stored statically so the console-input thread can send it a cancel request.
             solver = manager;
-            manager.InfoLogged += WriteConsoleMessage;
-            manager.DebugLogged += WriteConsoleError;
-            manager.Completed += OnExchangeCompleted;
-            // Must be created before StartSync, since OnExchangeCompleted may set it as soon as
+            manager.MessageSent += WriteConsoleMessage;
+            manager.ErrorSent += WriteConsoleError;
+            manager.DataTransferFinished += OnExchangeCompleted;
+            // Must be created before StartDataTransfer, since OnExchangeCompleted may set it as soon as
             // the exchange finishes.
             cancelEvent = new ManualResetEvent(false);
             // запуск обмена
-            manager.StartSync();
+            manager.StartDataTransfer();
             // с этого момента запрос на отмену может быть передан менеджеру обмена
             watiCancelInputEvent.Set();
             // Blocks the main thread until OnExchangeCompleted signals; with one handle, index 0
             // is the only possible result.
             if (WaitHandle.WaitAny(new WaitHandle[] { cancelEvent }) == 0)
             {
-                manager.InfoLogged -= WriteConsoleMessage;
-                manager.DebugLogged -= WriteConsoleError;
+                manager.MessageSent -= WriteConsoleMessage;
+                manager.ErrorSent -= WriteConsoleError;
                 if (closeConnection && DB.g_Connection != null && DB.g_Connection.State == ConnectionState.Open)
                 {
                     DB.g_Connection.Close();
@@ -578,7 +578,7 @@ namespace Api
         /// <summary>
         ///  Обработчик завершения обмена.
         /// </summary>
-        private static void OnExchangeCompleted(Bucket result)
+        private static void OnExchangeCompleted(DataTransferResult result)
         {
             // отправим сигнал о штатном завершении работы, запрос на Cancel больше не принимается
             cancelEvent.Set();
@@ -594,7 +594,7 @@ namespace Api
             // Runs on a background thread. Reading stdin until the exact line "cancel", which the
             // desktop program writes, it ends quietly at end of input or when the thread is aborted.
             string consoleInput = string.Empty;
-            // The wait for readiness matters: the cancel phrase may arrive before StartSync, and
+            // The wait for readiness matters: the cancel phrase may arrive before StartDataTransfer, and
             // solver is only usable after the event is set.
             try
             {
@@ -614,7 +614,7 @@ namespace Api
                 if (WaitHandle.WaitAny(new WaitHandle[] { watiCancelInputEvent }) == 0)
                 {
                     // отправка запроса на отмену
-                    solver.RequestCancel();
+                    solver.CancelStart();
                 }
             }
             catch (ThreadAbortException)
