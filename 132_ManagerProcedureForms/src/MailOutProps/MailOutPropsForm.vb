@@ -1,3 +1,4 @@
+Imports App.Tuples
 Imports System.IO
 Imports log4net
 Imports OBVEVO.Data
@@ -84,7 +85,7 @@ Partial Public Class MailOutPropsForm
 
     Private LogEvent As Boolean = False
 
-    Private mo_MeasureTextProvider As MeasureTextProvider
+    Private mo_MeasureTextProvider As RequestDescriptionBuilder
 
     Private ReadOnly mcol_Project As GARTARO.Domain.ProjectGroup
     Private ReadOnly mb_ShowMailsSection As Boolean = True
@@ -167,7 +168,7 @@ Partial Public Class MailOutPropsForm
 
         linkRecipient.Init(New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.OPF), False)
 
-        mo_MeasureTextProvider = New MeasureTextProvider(mg_ProcID, mg_ParentProcID)
+        mo_MeasureTextProvider = New RequestDescriptionBuilder(mg_ProcID, mg_ParentProcID)
 
         If OBVEVO.Common.Common.g_IsProPlus Then
             ' Находим проект привязанный к МАУ
@@ -1503,7 +1504,7 @@ Partial Public Class MailOutPropsForm
             ' measure_report_type.
             If mo_MailOutRow Is Nothing Then
                 txtMeasureText.Text = _
-                mo_MeasureTextProvider.GetMeasureText(CType(comboTypeRequest.SelectedValue, DBCommon.RequestTypeEnum), linkRecipient.txtText.Text, txtDocumentName.Text, MeasureTextProvider.MailOutOption.None, False, False)
+                mo_MeasureTextProvider.BuildRequestText(CType(comboTypeRequest.SelectedValue, DBCommon.RequestTypeEnum), linkRecipient.txtText.Text, txtDocumentName.Text, RequestDescriptionBuilder.SpouseRelation.None, False, False)
             Else
                 txtMeasureText.Text = _GetMeasureText()
             End If
@@ -1525,21 +1526,21 @@ Partial Public Class MailOutPropsForm
         ' measure_report_type.
         If mo_MailOutRow.IspersonList_jsonNull OrElse String.IsNullOrEmpty(mo_MailOutRow.personList_json) Then
             ' Если список лиц пуст, то берем формулировку по типу запроса
-            Dim maybeValidValue As MeasureTextProvider.MailOutOption = CType(If(Not mo_MailOutRow Is Nothing AndAlso mo_MailOutRow.measure_report_type <= 2, mo_MailOutRow.measure_report_type, 0), MeasureTextProvider.MailOutOption)
-            t = mo_MeasureTextProvider.GetMeasureText(CType(comboTypeRequest.SelectedValue, DBCommon.RequestTypeEnum), linkRecipient.txtText.Text, txtDocumentName.Text, maybeValidValue, False, False)
+            Dim maybeValidValue As RequestDescriptionBuilder.SpouseRelation = CType(If(Not mo_MailOutRow Is Nothing AndAlso mo_MailOutRow.measure_report_type <= 2, mo_MailOutRow.measure_report_type, 0), RequestDescriptionBuilder.SpouseRelation)
+            t = mo_MeasureTextProvider.BuildRequestText(CType(comboTypeRequest.SelectedValue, DBCommon.RequestTypeEnum), linkRecipient.txtText.Text, txtDocumentName.Text, maybeValidValue, False, False)
         Else
             ' А если список лиц есть, то формируем по нему
             Dim tm As IPacketRequestMeasureBuilder = PacketRequestFactory.CoreFactory.BuildPacketRequestMeasureBuilder(CType(comboTypeRequest.SelectedValue, RequestTypeEnum))
 
             If tm Is Nothing Then
-                t = mo_MeasureTextProvider.GetMeasureText(CType(comboTypeRequest.SelectedValue, DBCommon.RequestTypeEnum), linkRecipient.txtText.Text, txtDocumentName.Text, MeasureTextProvider.MailOutOption.None, False, False)
+                t = mo_MeasureTextProvider.BuildRequestText(CType(comboTypeRequest.SelectedValue, DBCommon.RequestTypeEnum), linkRecipient.txtText.Text, txtDocumentName.Text, RequestDescriptionBuilder.SpouseRelation.None, False, False)
             Else
                 Dim personList = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PersonInfo())(mo_MailOutRow.personList_json)
 
                 ' An empty JSON array is treated like a missing list.
                 If personList.Length = 0 Then
-                    Dim maybeValidValue As MeasureTextProvider.MailOutOption = CType(If(Not mo_MailOutRow Is Nothing AndAlso mo_MailOutRow.measure_report_type <= 2, mo_MailOutRow.measure_report_type, 0), MeasureTextProvider.MailOutOption)
-                    t = mo_MeasureTextProvider.GetMeasureText(CType(comboTypeRequest.SelectedValue, DBCommon.RequestTypeEnum), linkRecipient.txtText.Text, txtDocumentName.Text, maybeValidValue, False, False)
+                    Dim maybeValidValue As RequestDescriptionBuilder.SpouseRelation = CType(If(Not mo_MailOutRow Is Nothing AndAlso mo_MailOutRow.measure_report_type <= 2, mo_MailOutRow.measure_report_type, 0), RequestDescriptionBuilder.SpouseRelation)
+                    t = mo_MeasureTextProvider.BuildRequestText(CType(comboTypeRequest.SelectedValue, DBCommon.RequestTypeEnum), linkRecipient.txtText.Text, txtDocumentName.Text, maybeValidValue, False, False)
                 Else
                     Dim sp As AboutWhoRequest = PacketRequestFactory.CoreFactory.BuildAboutWhoRequest(personList)
 

@@ -99,7 +99,7 @@ Partial Public Class ClaimQueueForm2
     ''' <param name="queueId">Идентификатор выбранной очереди</param>
     ''' <remarks></remarks>
     Private Sub OnRegisterClaim(ByVal queueId As Byte)
-        Dim claimDialog As New ClaimEditDialog(documentId, queueId, Guid.Empty, "")
+        Dim claimDialog As New ClaimEditForm(documentId, queueId, Guid.Empty, "")
         ' The selector is closed before the editor opens, so the editor is owned by the main form.
         Hide()
         Close()

@@ -19,7 +19,7 @@ Namespace ManagerProcedureForms
         Public Shared Function SelectCreditorClaim(procedureRow As ManagerProcedureDS.ManagerProcedureRow, Optional fromSpouse As Boolean = False,
                                  Optional bizRegId As Guid = Nothing, Optional sourceId As Guid = Nothing, Optional duNumber As String = "", Optional duDate As String = "", Optional extraText As String = "",
                                  Optional flag As Boolean = False, Optional claimKey As String = "", Optional rowKey As String = "", Optional claimName As String = "",
-                                 Optional options As ClaimEditorOptions = Nothing, Optional owner As IWin32Window = Nothing) As CreditorRegistryDS.CreditorClaimRow
+                                 Optional options As CreditorClaimForm.SettingFlagsBuilder = Nothing, Optional owner As IWin32Window = Nothing) As CreditorRegistryDS.CreditorClaimRow
             Using queueForm As New ClaimQueueForm(fromSpouse)
                 If queueForm.ShowDialog(owner) = DialogResult.OK Then
                     ' The queue and part chosen in the first dialog decide the editor that opens.
@@ -42,13 +42,13 @@ Namespace ManagerProcedureForms
         Public Shared Function EditCreditorClaim(procedureRow As ManagerProcedureDS.ManagerProcedureRow, queue As Byte, part As Byte,
                                  Optional bizRegId As Guid = Nothing, Optional sourceId As Guid = Nothing, Optional duNumber As String = "", Optional duDate As String = "", Optional extraText As String = "",
                                  Optional flag As Boolean = False, Optional claimKey As String = "", Optional rowKey As String = "", Optional claimName As String = "",
-                                 Optional options As ClaimEditorOptions = Nothing,
+                                 Optional options As CreditorClaimForm.SettingFlagsBuilder = Nothing,
                                  Optional owner As IWin32Window = Nothing) As CreditorRegistryDS.CreditorClaimRow
 
             ' The fourth argument is True only when part is 3.
-            Using editorForm As New ClaimEditorForm(procedureRow.manproc_id, queue, part, part = 3, bizRegId, sourceId, flag, rowKey, claimKey, duNumber, duDate, extraText, "", claimName)
-                ' When no options are given, the form keeps its own jfi.
-                If options IsNot Nothing Then editorForm.jfi = options
+            Using editorForm As New CreditorClaimForm(procedureRow.manproc_id, queue, part, part = 3, bizRegId, sourceId, flag, rowKey, claimKey, duNumber, duDate, extraText, "", claimName)
+                ' When no options are given, the form keeps its own Session.
+                If options IsNot Nothing Then editorForm.Session = options
                 If editorForm.ShowDialog(owner) = DialogResult.OK Then
 
                     Return editorForm.GetClaimRow
@@ -59,20 +59,20 @@ Namespace ManagerProcedureForms
             Return Nothing
 
         End Function
-        Public Shared Function OpenClaimEditor(procedureRow As ManagerProcedureDS.ManagerProcedureRow, claimId As Guid, Optional options As ClaimEditorOptions = Nothing, Optional owner As IWin32Window = Nothing) As CreditorRegistryDS.CreditorClaimRow
-            Using editorForm As New ClaimEditorForm(claimId, procedureRow.manproc_id, False, False, False, Nothing)
-                If options IsNot Nothing Then editorForm.jfi = options
+        Public Shared Function OpenClaimEditor(procedureRow As ManagerProcedureDS.ManagerProcedureRow, claimId As Guid, Optional options As CreditorClaimForm.SettingFlagsBuilder = Nothing, Optional owner As IWin32Window = Nothing) As CreditorRegistryDS.CreditorClaimRow
+            Using editorForm As New CreditorClaimForm(claimId, procedureRow.manproc_id, False, False, False, Nothing)
+                If options IsNot Nothing Then editorForm.Session = options
                 If editorForm.ShowDialog(owner) = DialogResult.OK Then Return editorForm.GetClaimRow
             End Using
             Return Nothing
         End Function
-        Public Shared Function EditClaimFromTab(tabInfo As TabItemInfo, Optional ByVal options As ClaimEditorOptions = Nothing, Optional ByVal owner As IWin32Window = Nothing) As Boolean
-            Using editorForm As New ClaimEditorForm(tabInfo.Claim.ClaimId, tabInfo.ManagerProcedure.ManProcId, False, False, False, Nothing)
-                If options IsNot Nothing Then editorForm.jfi = options
-                ' The dialog result is ignored. jfz is returned whether the user confirmed or
+        Public Shared Function EditClaimFromTab(tabInfo As TabItemInfo, Optional ByVal options As CreditorClaimForm.SettingFlagsBuilder = Nothing, Optional ByVal owner As IWin32Window = Nothing) As Boolean
+            Using editorForm As New CreditorClaimForm(tabInfo.Claim.ClaimId, tabInfo.ManagerProcedure.ManProcId, False, False, False, Nothing)
+                If options IsNot Nothing Then editorForm.Session = options
+                ' The dialog result is ignored. IsRestarting is returned whether the user confirmed or
                 ' cancelled.
                 editorForm.ShowDialog(owner)
-                Return editorForm.jfz
+                Return editorForm.IsRestarting
             End Using
 
         End Function

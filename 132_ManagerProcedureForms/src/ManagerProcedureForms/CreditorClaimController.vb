@@ -224,7 +224,7 @@ Public Class CreditorClaimController
     If Not ClaimRow.Isnumber_lineNull Then
       numberLine = ClaimRow.number_line.ToString
     End If
-    Dim fm As New ClaimEditDialog(ClaimRow.claim_id, AMAState.ManProcId, False, numberLine, False, Guid.Empty)
+    Dim fm As New ClaimEditForm(ClaimRow.claim_id, AMAState.ManProcId, False, numberLine, False, Guid.Empty)
     If fm.ShowDialog = DialogResult.OK Then
       DoCommand("Refresh")
     End If
@@ -238,7 +238,7 @@ Public Class CreditorClaimController
       Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
       Return
     End If
-    Dim fm As New ClaimEditDialog(AMAState.ManProcId, queue, Guid.Empty, "")
+    Dim fm As New ClaimEditForm(AMAState.ManProcId, queue, Guid.Empty, "")
     If fm.ShowDialog = DialogResult.OK Then
       DoCommand("Refresh")
     End If
@@ -480,7 +480,7 @@ Public Class CreditorClaimController
     If Me.ClaimRow Is Nothing Then
       Return
     End If
-    Dim fm As New ClaimEditDialog(Me.ClaimRow.claim_id, AMAState.ManProcId, True, "", False, Guid.Empty)
+    Dim fm As New ClaimEditForm(Me.ClaimRow.claim_id, AMAState.ManProcId, True, "", False, Guid.Empty)
     If fm.ShowDialog() = DialogResult.OK Then
       DoCommand("Refresh")
       AMAState.GridContentView.ContentViewGrid.Grid.SelectedRows.Clear()

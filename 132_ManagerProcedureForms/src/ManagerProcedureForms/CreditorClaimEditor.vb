@@ -69,13 +69,13 @@ Public Class CreditorClaimEditor
                               Optional claimId As Guid = Nothing,
                               Optional selections As List(Of SelectionInfo) = Nothing,
                               Optional relatedId As Guid = Nothing,
-                              Optional saveOptions As ClaimEditDialog.SaveOptionsHolder = Nothing,
+                              Optional saveOptions As ClaimEditForm.FormSettingsHolder = Nothing,
                               Optional owner As IWin32Window = Nothing) As GARTARO.Data.CS.CurrentCreditorClaim.Models.CurrentCreditorClaimModel
         ' With no claim rows there is nothing to edit, and no dialog is shown.
         If registry Is Nothing OrElse Not registry.CreditorClaim().Any Then Return Nothing
-        Using dialog As New ClaimEditDialog(procedureId, registry, claimId, selections, False, False, relatedId)
+        Using dialog As New ClaimEditForm(procedureId, registry, claimId, selections, False, False, relatedId)
             If Not saveOptions Is Nothing Then
-                dialog.ear = saveOptions
+                dialog.FormSettings = saveOptions
             End If
             ' The results are read inside the Using block, before the dialog is disposed. Cancel
             ' returns Nothing.

@@ -1,3 +1,4 @@
+Imports App.Tuples
 Imports App.Analytics.Requests
 Imports Approvals
 Imports GARTARO.PacketRequest.Factory
@@ -32,7 +33,7 @@ Public Class MailOutCreator
     ''' <summary>
     ''' Серилизация массива получателей с последующим добавлением в таблицу исходящих
     ''' </summary>
-    Public Sub CreateRecipientMailOuts(recipients As RecipientsModel(), Optional isPacket As Boolean = False, Optional hasMailNumber As Boolean = False, Optional documentName As String = "", Optional recipientKind As PartyKind = PartyKind.Debtor, Optional reportOption As ReportPhraseBuilder.MailOutOption = ReportPhraseBuilder.MailOutOption.None, Optional mailNumber As String = Nothing, Optional documentId As Guid = Nothing)
+    Public Sub CreateRecipientMailOuts(recipients As RecipientsModel(), Optional isPacket As Boolean = False, Optional hasMailNumber As Boolean = False, Optional documentName As String = "", Optional recipientKind As PartyKind = PartyKind.Debtor, Optional reportOption As RequestDescriptionBuilder.SpouseRelation = RequestDescriptionBuilder.SpouseRelation.None, Optional mailNumber As String = Nothing, Optional documentId As Guid = Nothing)
         ' A failure for one recipient is logged and the loop goes on. Failures outside the loop
         ' are rethrown, wrapping the original exception.
         Try
@@ -151,7 +152,7 @@ Public Class MailOutCreator
         End If
     End Sub
 
-    Private Sub CreateMailOutRecord(recipientName As String, recipientAddress As String, recipientTitle As String, sendDate As Date, mailNumber As String, procedureId As Guid, debtorSex As Boolean, isPacket As Boolean, hasMailNumber As Boolean, documentName As String, recipientKind As PartyKind, responseWaitingDate As Date, Optional isPhysicalPerson As Boolean = False, Optional documentId As Guid = Nothing, Optional reportOption As ReportPhraseBuilder.MailOutOption = ReportPhraseBuilder.MailOutOption.None)
+    Private Sub CreateMailOutRecord(recipientName As String, recipientAddress As String, recipientTitle As String, sendDate As Date, mailNumber As String, procedureId As Guid, debtorSex As Boolean, isPacket As Boolean, hasMailNumber As Boolean, documentName As String, recipientKind As PartyKind, responseWaitingDate As Date, Optional isPhysicalPerson As Boolean = False, Optional documentId As Guid = Nothing, Optional reportOption As RequestDescriptionBuilder.SpouseRelation = RequestDescriptionBuilder.SpouseRelation.None)
         ' Documents whose id converts to one of these numbers are never included in the report.
         Dim excludedDocumentIds As Long() = {10130, 10244, 10067, 284, 373}
         Dim documentIdValue As Object = IIf(IsNothing(documentId), New Guid, documentId)
@@ -190,10 +191,10 @@ Public Class MailOutCreator
         If isPacket Then
             If Not Me.IsExcludedFromReport(typerequest, recipientTitle, recipientKind) Then
                 DBCommon.SetDbValue(mailoutrow, "include_report", "True", DBCommon.DBTypeEnum.Boolean)
-                Dim phraseBuilder As New ReportPhraseBuilder(procedureId, procedureId)
+                Dim phraseBuilder As New RequestDescriptionBuilder(procedureId, procedureId)
                 ' The packet phrase uses the caller's reportOption and always passes False for the
                 ' physical-person flag.
-                Dim _reportstring = phraseBuilder.BuildPhrase(CType(typerequest, DBCommon.RequestTypeEnum), recipientName, documentName, reportOption, debtorSex, False)
+                Dim _reportstring = phraseBuilder.BuildRequestText(CType(typerequest, DBCommon.RequestTypeEnum), recipientName, documentName, reportOption, debtorSex, False)
                 DBCommon.SetDbValue(mailoutrow, "report_string", _reportstring, DBCommon.DBTypeEnum.String)
             Else
                 DBCommon.SetDbValue(mailoutrow, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
@@ -203,9 +204,9 @@ Public Class MailOutCreator
         ElseIf documentName.Contains("Ходатайство") OrElse excludedDocumentIds.Contains(Util.ConvertGuidToLong(CType(documentId, Guid))) Then
             DBCommon.SetDbValue(mailoutrow, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
         Else
-            Dim phraseBuilder As New ReportPhraseBuilder(procedureId, procedureId)
+            Dim phraseBuilder As New RequestDescriptionBuilder(procedureId, procedureId)
             DBCommon.SetDbValue(mailoutrow, "include_report", "True", DBCommon.DBTypeEnum.Boolean)
-            Dim report_string = phraseBuilder.BuildPhrase(CType(typerequest, DBCommon.RequestTypeEnum), recipientName, documentName, ReportPhraseBuilder.MailOutOption.None, debtorSex, isPhysicalPerson)
+            Dim report_string = phraseBuilder.BuildRequestText(CType(typerequest, DBCommon.RequestTypeEnum), recipientName, documentName, RequestDescriptionBuilder.SpouseRelation.None, debtorSex, isPhysicalPerson)
             DBCommon.SetDbValue(mailoutrow, "report_string", report_string, DBCommon.DBTypeEnum.String)
         End If
         DBCommon.SetDbValue(mailoutrow, "document_name", documentName, DBCommon.DBTypeEnum.String)

@@ -80,7 +80,7 @@ Public Class MainClaimSelectionForm
                 Dim propertiesForm As New ClaimPropertiesForm(selectedClaim.claim_id, _selectedClaimId, False, False, True)
                 propertiesForm.ShowDialog()
             Else
-                Dim editorForm As New ClaimEditorForm(selectedClaim.claim_id, _selectedClaimId, False, False, True, Guid.Empty)
+                Dim editorForm As New CreditorClaimForm(selectedClaim.claim_id, _selectedClaimId, False, False, True, Guid.Empty)
                 editorForm.ShowDialog()
             End If
         End If

@@ -591,7 +591,7 @@ Partial Public Class MainController
             ' The claim edit dialog opens only when the form added at least one claim and the
             ' user's open_create_form_claim_cur flag is off. Only the first added claim is opened.
             If CreditorClaimDataTable.CreditorClaim.Count > 0 AndAlso Not BO.UserBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentUser.Id).User(0).open_create_form_claim_cur Then
-                Dim claimDialog = New ClaimEditDialog(CreditorClaimDataTable.CreditorClaim(0), AMAState.ManProcId, False)
+                Dim claimDialog = New ClaimEditForm(CreditorClaimDataTable.CreditorClaim(0), AMAState.ManProcId, False)
                 claimDialog.ShowDialog()
             End If
             DoCommand("Refresh")

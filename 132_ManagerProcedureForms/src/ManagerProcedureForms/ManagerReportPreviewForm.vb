@@ -2338,7 +2338,7 @@ Namespace ManagerProcedureForms
                 ' The document row is found by the id chosen in FillDebtorInfo, and its name
                 ' becomes the document name on the mail records.
                 Dim doc = DocumentBO.GetById(documentId).Document(0)
-                _mailOutCreator.CreateRecipientMailOuts(recipients, False, True, doc.name, PartyKind.Debtor, MailOutOption.None, mailOutNumber, Guid.Empty)
+                _mailOutCreator.CreateRecipientMailOuts(recipients, False, True, doc.name, PartyKind.Debtor, Global.App.Tuples.RequestDescriptionBuilder.SpouseRelation.None, mailOutNumber, Guid.Empty)
 
                 Return True
             End If

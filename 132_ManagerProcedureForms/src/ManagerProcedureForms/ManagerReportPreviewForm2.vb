@@ -300,7 +300,7 @@ Public Class ManagerReportPreviewForm2
             analytic.SendAction("Превью отчета (главная форма).", "Добавить в делопроизводство", progProcData.Item1)
 
             ' progProcData holds the short procedure code (Item1) and the report name (Item2).
-            FormEditData.CreateRecipientMailOuts(selectedRecipients, False, True, progProcData.Item2, PartyKind.Debtor, MailOutOption.None, mailOutNumber, Nothing)
+            FormEditData.CreateRecipientMailOuts(selectedRecipients, False, True, progProcData.Item2, PartyKind.Debtor, Global.App.Tuples.RequestDescriptionBuilder.SpouseRelation.None, mailOutNumber, Nothing)
             Return True
 
         End If

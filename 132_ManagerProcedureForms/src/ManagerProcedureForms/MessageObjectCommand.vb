@@ -268,7 +268,7 @@ Namespace ManagerProcedureForms
 
             If creditorRegistryDS.CreditorClaim.Count = 0 Then Return
 
-            Dim claimForm As New ClaimEditorForm(claimId, creditorRegistryDS.CreditorClaim(0).manproc_id, False, False, False, Guid.Empty)
+            Dim claimForm As New CreditorClaimForm(claimId, creditorRegistryDS.CreditorClaim(0).manproc_id, False, False, False, Guid.Empty)
             claimForm.ShowDialog(_mainForm)
         End Sub
 

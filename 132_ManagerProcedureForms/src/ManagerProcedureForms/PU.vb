@@ -1,4 +1,4 @@
-Imports valvinia.[mod].rosa.bind_ama
+Imports valvinia.[mod].obledor.bind_ama
 Imports valvinia.[mod].rsem.binded
 Imports valvinia.[mod].rsem.bind_ama
 Imports OBVEVO.Common

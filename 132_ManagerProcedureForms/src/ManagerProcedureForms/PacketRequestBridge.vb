@@ -909,8 +909,8 @@ Public Class PacketRequestBridge
     End Function
 
     Public Function GetMeasureText(reportType As RequestTypeEnum, requestName As String, recipientName As String, measureType As MeasureReportType, includeFirst As Boolean, includeSecond As Boolean) As String Implements IPacketRequestBridge.GetMeasureText
-        Dim measureBo As New Global.App.Analytics.Requests.MeasureBO(_procedureId, _procedureId)
-        Return measureBo.GetMeasureText(reportType, requestName, recipientName, measureType, includeFirst, includeSecond)
+        Dim measureBo As New Global.App.Tuples.RequestDescriptionBuilder(_procedureId, _procedureId)
+        Return measureBo.BuildRequestText(reportType, requestName, recipientName, measureType, includeFirst, includeSecond)
     End Function
 
     ''' <summary>

@@ -265,7 +265,7 @@ Namespace ManagerProcedureForms
             End Get
         End Property
 
-        Public Sub SelectRowByClaim(ByVal form As ClaimEditorForm)
+        Public Sub SelectRowByClaim(ByVal form As CreditorClaimForm)
             AMAState.GridContentView.ContentViewGrid.Grid.SelectedRows.Clear()
             Dim row As Xceed.Grid.Row = OBVEVO.UIBase.GridRowHelper.FindRowById(AMAState.GridContentView.ContentViewGrid.Grid, form.GetClaimRow.claim_id, AMAState.GridContentView.ContentViewState.IndexColumnName)
             SelectRow(row)
@@ -395,7 +395,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Sub NewClaim(ByVal queue As Byte, ByVal part As Byte)
-            Dim ll As New ClaimEditorForm(AMAState.ManProcId, queue, part, False, Guid.Empty, Guid.Empty, False, "", "", "", "", "", "", "")
+            Dim ll As New CreditorClaimForm(AMAState.ManProcId, queue, part, False, Guid.Empty, Guid.Empty, False, "", "", "", "", "", "", "")
             If ll.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 DoCommand("Refresh")
             End If
@@ -414,10 +414,10 @@ Namespace ManagerProcedureForms
 
         Private Sub RegistryClaim()
             If ClaimRow IsNot Nothing Then
-                Using cp As New ClaimEditorForm(ClaimRow.claim_id, AMAState.ManProcId, False, False, False, Guid.Empty)
+                Using cp As New CreditorClaimForm(ClaimRow.claim_id, AMAState.ManProcId, False, False, False, Guid.Empty)
                     cp.ShowDialog()
                     ' Refresh depends on the editor's change flag, not on how the dialog closed.
-                    If cp.isClaimChanged Then
+                    If cp.IsRestarting Then
                         DoCommand("Refresh")
                     End If
                 End Using
@@ -598,7 +598,7 @@ Namespace ManagerProcedureForms
             End Select
 
             If ClaimRow IsNot Nothing Then
-                Dim cp As New ClaimEditorForm(ClaimRow.claim_id, AMAState.ManProcId, True, False, False, Guid.Empty)
+                Dim cp As New CreditorClaimForm(ClaimRow.claim_id, AMAState.ManProcId, True, False, False, Guid.Empty)
                 If cp.ShowDialog() = DialogResult.OK Then
                     DoCommand("Refresh")
                 End If

@@ -109,16 +109,16 @@ Public Class SelectQueueForm
 
     Private Sub OnRegisterClaim(ByVal queueNumber As Byte, ByVal queuePart As Byte)
         ' The fourth argument is True only when queuePart is 3.
-        Dim claimForm As ClaimEditorForm = New ClaimEditorForm(Me._documentId, queueNumber, queuePart, queuePart = 3, Me._firstId, Me._secondId, Me._flag, Me._text1, Me._text2, Me._text3, Me._text4, Me._text5, "", "")
+        Dim claimForm As CreditorClaimForm = New CreditorClaimForm(Me._documentId, queueNumber, queuePart, queuePart = 3, Me._firstId, Me._secondId, Me._flag, Me._text1, Me._text2, Me._text3, Me._text4, Me._text5, "", "")
         ' This form closes itself on Deactivate, so it is hidden and closed before the modal
         ' editor opens over the main form.
         Me.Hide()
         Me.Close()
 
         claimForm.ShowDialog(_controller.AMAState.MainForm)
-        ' The registry is refreshed before the row is selected, and neither happens unless jfz is
+        ' The registry is refreshed before the row is selected, and neither happens unless IsRestarting is
         ' True after the editor closes.
-        If claimForm.jfz Then
+        If claimForm.IsRestarting Then
             AMABaseController.Instance.DoCommand("Refresh")
             CType(AMABaseController.Instance, RegistryClaimController).SelectRowByClaim(claimForm)
         End If

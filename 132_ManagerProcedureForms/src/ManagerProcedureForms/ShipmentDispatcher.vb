@@ -1,6 +1,7 @@
 Imports OBVEVO.Data.MailOutDS
 Imports OBVEVO.Analytics.RussianPost.Models
 Imports Exchange
+Imports Accounting
 
 Namespace ManagerProcedureForms
 
@@ -21,7 +22,7 @@ Namespace ManagerProcedureForms
             ByVal mailRows As List(Of MailOutRow),
              ByVal cleanAddresses As List(Of CleanAddressResponse),
               ByVal noticeType As String,
-            ByVal orderPrefix As String, ByVal postOfficeCode As String, ByVal paymentMethod As String, ByVal deliveryOptions As E.DeliveryOptions, ByVal mailFormat As E.MailFormat) As ShipmentResponse
+            ByVal orderPrefix As String, ByVal postOfficeCode As String, ByVal paymentMethod As String, ByVal deliveryOptions As PostalMailHelper.ReturnOption, ByVal mailFormat As PostalMailHelper.MailCategory) As ShipmentResponse
             Try
                 Dim requests = New List(Of ShipmentRequest)
                 For Each row In mailRows
@@ -52,7 +53,7 @@ Namespace ManagerProcedureForms
             ByVal row As MailOutRow,
             ByVal cleanAddresses As List(Of CleanAddressResponse),
             ByVal noticeType As String,
-            ByVal orderNum As String, ByVal postOfficeCode As String, ByVal paymentMethod As String, ByVal deliveryOptions As E.DeliveryOptions, ByVal mailFormat As E.MailFormat) As ShipmentRequest
+            ByVal orderNum As String, ByVal postOfficeCode As String, ByVal paymentMethod As String, ByVal deliveryOptions As PostalMailHelper.ReturnOption, ByVal mailFormat As PostalMailHelper.MailCategory) As ShipmentRequest
             Dim address = (From m In cleanAddresses
                            Where m.id = row.mail_id.ToString()).FirstOrDefault()
 
@@ -72,19 +73,19 @@ Namespace ManagerProcedureForms
 
             ' An unlisted format leaves mail_type and mail_category empty.
             Select Case mailFormat
-                Case E.MailFormat.SimpleLetter
+                Case PostalMailHelper.MailCategory.SimpleLetter
                     request.mail_type = "LETTER"
                     request.mail_category = "SIMPLE"
-                Case E.MailFormat.OrderedLetter
+                Case PostalMailHelper.MailCategory.OrderedLetter
                     request.mail_type = "LETTER"
                     request.mail_category = "ORDERED"
-                Case E.MailFormat.PremiumOrderedLetter
+                Case PostalMailHelper.MailCategory.PremiumOrderedLetter
                     request.mail_type = "LETTER_CLASS_1"
                     request.mail_category = "ORDERED"
-                Case E.MailFormat.SimpleParcel
+                Case PostalMailHelper.MailCategory.SimpleParcel
                     request.mail_type = "BANDEROL"
                     request.mail_category = "SIMPLE"
-                Case E.MailFormat.OrderedParcel
+                Case PostalMailHelper.MailCategory.OrderedParcel
                     request.mail_type = "BANDEROL"
                     request.mail_category = "ORDERED"
             End Select
@@ -120,7 +121,7 @@ Namespace ManagerProcedureForms
                     request.payment_method = RussianPostPaymentMethods.cashless.ToString()
             End Select
 
-            request.NoReturn = E.A(deliveryOptions)
+            request.NoReturn = PostalMailHelper.GetReturnFlag(deliveryOptions)
             request.envelope_type = GetEnvelopeType(row.type_envelope)
             request.recipient_name = row.sender
             request.mail_direct = 643

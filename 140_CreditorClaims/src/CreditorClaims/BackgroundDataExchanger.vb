@@ -10,7 +10,7 @@ Namespace CreditorClaims
     ''' DataTransfer_Console.exe, relays its output and restarts planning after each run.
     ''' </summary>
     Public Class BackgroundDataExchanger
-        Implements OBVEVO.CaseBook.IAutoDataTransfer, System.IDisposable
+        Implements OBVEVO.DataExchange.IAutoDataTransfer, System.IDisposable
 
 #Region "Константы"
 
@@ -72,7 +72,7 @@ Namespace CreditorClaims
         ''' <remarks>
         ''' Если значение равно Nothing, обмен данных не запущен
         ''' </remarks>
-        Private DataTransferSettings As OBVEVO.CaseBook.DataTransferSettings = Nothing
+        Private DataTransferSettings As OBVEVO.DataExchange.DataTransferSettings = Nothing
 
         ''' <summary>
         ''' Путь к временному файлу для передачи настроек
@@ -182,15 +182,15 @@ Namespace CreditorClaims
 
         End Sub
 
-        Public Event DataExchangeStarted As Action Implements OBVEVO.CaseBook.IAutoDataTransfer.DataExchangeStarted
+        Public Event DataExchangeStarted As Action
 
-        Public Event DataExchangeFinished As Action Implements OBVEVO.CaseBook.IAutoDataTransfer.DataExchangeFinished
+        Public Event DataExchangeFinished As Action Implements OBVEVO.DataExchange.IAutoDataTransfer.DataExchangeFinished
 
         ''' <summary>
         ''' Идёт ли в настоящий момент обмен данных (неважно какого типа)
         ''' </summary>
         ''' <returns></returns>
-        Public ReadOnly Property IsDataExchangeProcessing As Boolean Implements OBVEVO.CaseBook.IAutoDataTransfer.IsDataExchangeProcessing
+        Public ReadOnly Property IsDataExchangeProcessing As Boolean
             Get
                 ' True from TransferData until the start of OnDataExchangeCompleted, for both
                 ' automatic and on-demand runs.
@@ -202,7 +202,7 @@ Namespace CreditorClaims
         ''' Текущие настройки обмена данных
         ''' </summary>
         ''' <returns></returns>
-        Public ReadOnly Property CurrentSettings As OBVEVO.CaseBook.DataTransferSettings Implements OBVEVO.CaseBook.IAutoDataTransfer.CurrentSettings
+        Public ReadOnly Property CurrentSettings As OBVEVO.DataExchange.DataTransferSettings Implements OBVEVO.DataExchange.IAutoDataTransfer.CurrentSettings
             Get
                 Return DataTransferSettings
             End Get
@@ -284,15 +284,15 @@ Namespace CreditorClaims
             Return messageBuilder.ToString()
         End Function
 
-        Public Event MessageSent As Action(Of String) Implements OBVEVO.CaseBook.IAutoDataTransfer.MessageSent
+        Public Event MessageSent As Action(Of String) Implements OBVEVO.DataExchange.IAutoDataTransfer.MessageSent
 
-        Public Event ErrorSent As Action(Of String) Implements OBVEVO.CaseBook.IAutoDataTransfer.ErrorSent
+        Public Event ErrorSent As Action(Of String) Implements OBVEVO.DataExchange.IAutoDataTransfer.ErrorSent
 
         ''' <summary>
         ''' Начать обмен данных по требованию
         ''' </summary>
         ''' <param name="transferSettings"></param>
-        Public Sub StartDataTransfer(ByVal transferSettings As OBVEVO.CaseBook.DataTransferSettings) Implements OBVEVO.CaseBook.IAutoDataTransfer.StartDataTransfer
+        Public Sub StartDataTransfer(ByVal transferSettings As OBVEVO.DataExchange.DataTransferSettings) Implements OBVEVO.DataExchange.IAutoDataTransfer.StartDataTransfer
 
             'Отменяем текущий обмен данных, если он существует
             StopAndAwaitCurrentDataTransfer()
@@ -308,7 +308,7 @@ Namespace CreditorClaims
         ''' Запуск обмена данных
         ''' </summary>
         ''' <param name="transferSettings"></param>
-        Private Sub StartProcess(ByVal transferSettings As OBVEVO.CaseBook.DataTransferSettings)
+        Private Sub StartProcess(ByVal transferSettings As OBVEVO.DataExchange.DataTransferSettings)
             Dim dataTransferProcess = CreateDataTransferProcess(transferSettings)
             TransferData(dataTransferProcess, transferSettings)
         End Sub
@@ -331,7 +331,7 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Отменяет обмен данных по требованию
         ''' </summary>
-        Public Sub CancelDataTransfer() Implements OBVEVO.CaseBook.IAutoDataTransfer.CancelDataTransfer
+        Public Sub CancelDataTransfer() Implements OBVEVO.DataExchange.IAutoDataTransfer.CancelDataTransfer
             Me.CancelAutomaticTransfer()
         End Sub
 
@@ -364,8 +364,8 @@ Namespace CreditorClaims
         ''' This is built from CurrentDataExchangeSettings, which WatchForStart refreshes before
         ''' each planned run.
         ''' </summary>
-        Private Function GetAutomaticDataExchangeSettings(ByVal isWithoutConflict As Boolean) As OBVEVO.CaseBook.DataTransferSettings
-            Dim automaticSettings As New OBVEVO.CaseBook.DataTransferSettings
+        Private Function GetAutomaticDataExchangeSettings(ByVal isWithoutConflict As Boolean) As OBVEVO.DataExchange.DataTransferSettings
+            Dim automaticSettings As New OBVEVO.DataExchange.DataTransferSettings
             automaticSettings.UserId = WorkspaceState.CurrentUser.Id
             automaticSettings.ManagerId = WorkspaceState.CurrentManagerId
             automaticSettings.AMAVersion = Settings.Instance.PRODUCT_VERSION_FULL
@@ -431,7 +431,7 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Загрузка процедур для обмена данных
         ''' </summary>
-        Private Function LoadDataTransferProceduresForAutomaticTransfer(ByVal isWithoutConflict As Boolean) As List(Of OBVEVO.CaseBook.DataTransferProcedureInfoShort)
+        Private Function LoadDataTransferProceduresForAutomaticTransfer(ByVal isWithoutConflict As Boolean) As List(Of OBVEVO.DataExchange.DataTransferProcedureInfoShort)
             Dim connection As IDbConnection = Nothing
             Try
                 Dim exchangeDs As DataExchangeDS = Nothing
@@ -444,7 +444,7 @@ Namespace CreditorClaims
                 ' only when an exception was raised before this point.
                 connection = Nothing
 
-                Dim procedures As New List(Of OBVEVO.CaseBook.DataTransferProcedureInfoShort)
+                Dim procedures As New List(Of OBVEVO.DataExchange.DataTransferProcedureInfoShort)
                 For Each row As DataExchangeDS.DataExchangeRow In exchangeDs.DataExchange
                     ' Rows without a finish date are never treated as recently updated.
                     If row.Isdate_exchange_finishNull = False Then
@@ -480,7 +480,7 @@ Namespace CreditorClaims
                 Return procedures
             Catch ex As Exception
                 logger.Error(ex.Message, ex)
-                Return New List(Of OBVEVO.CaseBook.DataTransferProcedureInfoShort)
+                Return New List(Of OBVEVO.DataExchange.DataTransferProcedureInfoShort)
             Finally
                 If connection IsNot Nothing Then
                     connection.Close()
@@ -490,8 +490,8 @@ Namespace CreditorClaims
             End Try
         End Function
 
-        Private Function MakeInfoAboutDataTransferProcedure(ByVal info As DataExchangeDS.DataExchangeRow) As OBVEVO.CaseBook.DataTransferProcedureInfoShort
-            Dim procedureInfo As New OBVEVO.CaseBook.DataTransferProcedureInfoShort
+        Private Function MakeInfoAboutDataTransferProcedure(ByVal info As DataExchangeDS.DataExchangeRow) As OBVEVO.DataExchange.DataTransferProcedureInfoShort
+            Dim procedureInfo As New OBVEVO.DataExchange.DataTransferProcedureInfoShort
             procedureInfo.AllowCTB = info.is_use_access_available
             procedureInfo.AllowSendKmToDatamart = info.is_use_data_mart_km
             procedureInfo.AllowSendRegistryToDatamart = info.is_use_data_mart
@@ -567,7 +567,7 @@ Namespace CreditorClaims
             Return Path.Combine(dateText, String.Format("{0}_{1}_{2}.txt", dateText, timeText, login))
         End Function
 
-        Private Function CreateDataTransferProcess(ByVal transferSettings As OBVEVO.CaseBook.DataTransferSettings) As Process
+        Private Function CreateDataTransferProcess(ByVal transferSettings As OBVEVO.DataExchange.DataTransferSettings) As Process
             Dim startInfo As New ProcessStartInfo
             Dim workingDirectory As String = Nothing
             Dim exePath As String = Nothing
@@ -622,7 +622,7 @@ Namespace CreditorClaims
             Return dataTransferProcess
         End Function
 
-        Private Sub TransferData(ByVal dataTransferProcess As Process, ByVal transferSettings As OBVEVO.CaseBook.DataTransferSettings)
+        Private Sub TransferData(ByVal dataTransferProcess As Process, ByVal transferSettings As OBVEVO.DataExchange.DataTransferSettings)
             ' The process must already be created. This method only stores it and queues
             ' RunProcess.
             If dataTransferProcess Is Nothing Then
