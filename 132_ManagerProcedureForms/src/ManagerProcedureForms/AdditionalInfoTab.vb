@@ -235,7 +235,7 @@ Public Class AdditionalInfoTab
         ' %QUERY is left in the URL as a literal placeholder; it is not replaced here.
         Dim mimelioUrl As String = String.Format("{0}/rest/company?auth_token={1}&query=%QUERY&limit=10&offset=0&ver={2}&options[category]=&options[region]=&options[city]=&options[street]=&options[ogrn]=&options[inn]=&options[okpo]=&options[bik]=&options[kpp]=&options[court]=&options[phone]=", mimelioHost, token, version)
         ' Inclusive comparison against local time, so support counts as active at the exact limit.
-        Dim supportIsActive As Boolean = Now <= AppSession.MaxSupportDate
+        Dim supportIsActive As Boolean = Now <= WorkspaceState.MaxSupportDate
         Dim searchSettings As New OBVEVO.Domain.Search.SearchSettings() With {.SearchUrl = mimelioUrl, .SupportIsActive = supportIsActive, .SearchAvailable = available, .Token = token, .Version = version}
         Return JsonConvert.SerializeObject(searchSettings)
     End Function

@@ -328,8 +328,8 @@ Public Class AnalyticsController
         AMAState.MainForm.pnlRightBottom.Controls.Add(control)
     End Sub
 
-    Private Function CreatePreviewControl(ByVal url As String) As RequestPanel
-        Dim viewPreview As New RequestPanel(url)
+    Private Function CreatePreviewControl(ByVal url As String) As RequestBrowser
+        Dim viewPreview As New RequestBrowser(url)
         viewPreview.Dock = DockStyle.Fill
         ' Previews are kept here until the controller is disposed.
         _disposables.Add(viewPreview)
@@ -388,8 +388,8 @@ Public Class AnalyticsController
         AddHandler previewView.RequestHasBeenSent, AddressOf PreviewView_RequestHasBeenSent
         AddHandler previewView.OpenDocument, AddressOf PreviewView_OpenDocument
         ShowList(previewView)
-        previewView.SetLoadBarVisible(True)
-        previewView.CenterLoadBar()
+        previewView.SetProgressVisible(True)
+        previewView.CenterProgressBar()
 
         ' The download and cache write run off the UI thread. Results reach the preview only
         ' through ReportProgress, whose handler runs on the thread that started the worker.
@@ -473,11 +473,11 @@ Public Class AnalyticsController
     ''' <remarks></remarks>
     Private Sub PreviewView_OpenDocument(ByVal sender As Object)
         Try
-            Dim view = DirectCast(sender, RequestPanel)
+            Dim view = DirectCast(sender, RequestBrowser)
             ' Centers the progress image. For example, a view 800 wide with a 32-wide image gives
             ' x = 384.
             view.ProgressBar.Location = New Point(CInt(view.Width / 2 - view.ProgressBar.Image.Width / 2), CInt(view.Height / 2 - view.ProgressBar.Image.Height / 2))
-            view.SetLoadBarVisible(True)
+            view.SetProgressVisible(True)
             Dim wrapper = DirectCast(view.Browser, WebBrowser).Document.GetElementById("pau-openreq-wrapper")
             Dim row = DirectCast(AMAState.CurrentRow, AnalyticsQueryDS.AnalyticsQueryRow)
             ' The name is "<type description> (<row name>)", with invalid path characters replaced
@@ -508,7 +508,7 @@ Public Class AnalyticsController
                                               writer.Write("</html>")
                                           End Using
                                           Dim wordFile = ComBO.HtmlToWord(filePath, False, False)
-                                          view.SetLoadBarVisible(False)
+                                          view.SetProgressVisible(False)
                                           ComBO.OpenWordDocument(wordFile, False, False, False, False, False, "")
                                       End Sub
             worker.RunWorkerAsync()
@@ -561,9 +561,9 @@ Public Class AnalyticsController
     Private Sub PreviewView_RequestHasBeenSent(ByVal sender As Object, ByVal arg As Integer)
         ' Starts the query check task at once so the newly sent request's status is polled without
         ' waiting.
-        AppSession.Instance.TaskCheckQueries.StartNow()
+        TaskScheduler.Instance.TaskCheckQueries.RunNow()
 
-        Dim view = CType(sender, RequestPanel)
+        Dim view = CType(sender, RequestBrowser)
         AMAState.MainForm.pnlRightBottom.Controls.Remove(view)
         AMAState.MainForm.pnlRightBottom.Controls(0).Show()
         AMAState.MainForm.Refresh()
@@ -674,7 +674,7 @@ Public Class AnalyticsController
     ''' </summary>
     Private Sub btnAnalyticsAut_click()
 
-        Dim ds As ManagerDS = ManagerBO.GetById(Global.AppSession.CurrentManagerId)
+        Dim ds As ManagerDS = ManagerBO.GetById(Global.WorkspaceState.CurrentManagerId)
         If ds.Manager.Count > 0 Then
             Dim managerRow As ManagerDS.ManagerRow = ds.Manager(0)
             'email заполняется из Содержания менеджера этим уже занимается модуль аналитики
@@ -716,7 +716,7 @@ Public Class AnalyticsController
     ''' </summary>
     Private Sub UpdateContactDataFromManager()
 
-        Dim ds As ManagerDS = ManagerBO.GetById(Global.AppSession.CurrentManagerId)
+        Dim ds As ManagerDS = ManagerBO.GetById(Global.WorkspaceState.CurrentManagerId)
         If ds.Manager.Count > 0 Then
             Dim managerRow As ManagerDS.ManagerRow = ds.Manager(0)
 

@@ -145,7 +145,7 @@ Public Class CreditorClaimController
   Public Sub DistributeClaims(ByVal queue As Byte)
     ' The employee permission check applies only in the ProPlus edition; without it any user may
     ' proceed.
-    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
       Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
       Return
     End If
@@ -177,7 +177,7 @@ Public Class CreditorClaimController
   End Sub
 
   Private Sub KommersantMessageAdd()
-    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
       Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
       Return
     End If
@@ -234,7 +234,7 @@ Public Class CreditorClaimController
 
 #Region "Общие методы"
   Private Sub NewClaimInner(ByVal queue As Byte)
-    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
       Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
       Return
     End If
@@ -245,7 +245,7 @@ Public Class CreditorClaimController
   End Sub
 
   Private Sub DelClaim()
-    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, AMAState.ProjectGroup, AppCommands.CommonEmployer.Delete) Then
+    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Delete) Then
       Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
       Return
     End If
@@ -426,7 +426,7 @@ Public Class CreditorClaimController
       If Not row.IsNull("claim") Then
         clmName += ", основание возникновения: " & row("claim")
       End If
-      logs.AddLogsToRow(DirectCast(row, CreditorClaimRow), action_comment, clmName, AppSession.CurrentEmployer.Id, AMAState.ManProcId, True, False)
+      logs.AddLogsToRow(DirectCast(row, CreditorClaimRow), action_comment, clmName, WorkspaceState.CurrentUser.Id, AMAState.ManProcId, True, False)
 
     Else
 
@@ -439,19 +439,19 @@ Public Class CreditorClaimController
       sm += String.Format(", сумма: {0}", CType(row("amount"), Double))
 
       If dataRowType Is GetType(AccountDS.AccountTransactionRow) Then
-        logs.AddLogsToRow(DirectCast(row, AccountDS.AccountTransactionRow), action_comment, sm, AppSession.CurrentEmployer.Id, AMAState.ManProcId)
+        logs.AddLogsToRow(DirectCast(row, AccountDS.AccountTransactionRow), action_comment, sm, WorkspaceState.CurrentUser.Id, AMAState.ManProcId)
       End If
       If dataRowType Is GetType(InternalDS.AccountingSummaryRow) Then
-        logs.AddLogsToRow(DirectCast(row, InternalDS.AccountingSummaryRow), action_comment, sm, AppSession.CurrentEmployer.Id, AMAState.ManProcId)
+        logs.AddLogsToRow(DirectCast(row, InternalDS.AccountingSummaryRow), action_comment, sm, WorkspaceState.CurrentUser.Id, AMAState.ManProcId)
       End If
       If dataRowType Is GetType(InternalDS.AccountingAllRow) Then
-        logs.AddLogsToRow(DirectCast(row, InternalDS.AccountingAllRow), action_comment, sm, AppSession.CurrentEmployer.Id, AMAState.ManProcId)
+        logs.AddLogsToRow(DirectCast(row, InternalDS.AccountingAllRow), action_comment, sm, WorkspaceState.CurrentUser.Id, AMAState.ManProcId)
       End If
       If dataRowType Is GetType(InternalDS.AccountingOutcomeRow) Then
-        logs.AddLogsToRow(DirectCast(row, InternalDS.AccountingOutcomeRow), action_comment, sm, AppSession.CurrentEmployer.Id, AMAState.ManProcId)
+        logs.AddLogsToRow(DirectCast(row, InternalDS.AccountingOutcomeRow), action_comment, sm, WorkspaceState.CurrentUser.Id, AMAState.ManProcId)
       End If
       If dataRowType Is GetType(InternalDS.AccountingIncomeRow) Then
-        logs.AddLogsToRow(DirectCast(row, InternalDS.AccountingIncomeRow), action_comment, sm, AppSession.CurrentEmployer.Id, AMAState.ManProcId)
+        logs.AddLogsToRow(DirectCast(row, InternalDS.AccountingIncomeRow), action_comment, sm, WorkspaceState.CurrentUser.Id, AMAState.ManProcId)
       End If
     End If
   End Sub
@@ -473,7 +473,7 @@ Public Class CreditorClaimController
   End Sub
 
   Private Sub CloneClaim()
-    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
       Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
       Return
     End If
@@ -495,7 +495,7 @@ Public Class CreditorClaimController
   End Sub
 
   Private Sub MoveClaimToQueue(ByVal claimCreditorQueue As Byte)
-    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
+    If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create) Then
       Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
       Return
     End If

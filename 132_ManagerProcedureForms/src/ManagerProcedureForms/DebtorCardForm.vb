@@ -259,7 +259,7 @@ Partial Public Class DebtorCardForm
 
         ' Search is unavailable when the license has no id. Support counts as active through
         ' MaxSupportDate.
-        Return JsonConvert.SerializeObject(New SearchSettings With {.SearchUrl = String.Format("{0}/rest/company", Settings.Instance.ALinkAnalytics), .Token = license_id, .SupportIsActive = (AppSession.MaxSupportDate >= Date.Now), .SearchAvailable = (Not String.IsNullOrEmpty(license_id)), .Version = Settings.Instance.PRODUCT_VERSION_FULL})
+        Return JsonConvert.SerializeObject(New SearchSettings With {.SearchUrl = String.Format("{0}/rest/company", Settings.Instance.ALinkAnalytics), .Token = license_id, .SupportIsActive = (WorkspaceState.MaxSupportDate >= Date.Now), .SearchAvailable = (Not String.IsNullOrEmpty(license_id)), .Version = Settings.Instance.PRODUCT_VERSION_FULL})
     End Function
 
     Public Sub OnCardStateChanged() Implements IExternalDebtorCard.OnCardStateChanged

@@ -41,7 +41,7 @@ Namespace ManagerProcedureForms
             Get
                 ' The getter always returns the shared MassaAllControllerInstance, whatever value
                 ' was last assigned through the setter.
-                Return MassaViewLauncher.MassaAllControllerInstance
+                Return EstateController.MassaAllControllerInstance
             End Get
             Set
                 MyBase.Controller = Value
@@ -54,9 +54,9 @@ Namespace ManagerProcedureForms
             End Get
         End Property
 
-        Protected ReadOnly Property CurrentController As MassaViewLauncher
+        Protected ReadOnly Property CurrentController As EstateController
             Get
-                ' The controller is converted to MassaViewLauncher, so the conversion fails at run
+                ' The controller is converted to EstateController, so the conversion fails at run
                 ' time if it is some other type.
                 Return Controller
             End Get
@@ -190,7 +190,7 @@ Namespace ManagerProcedureForms
             ' Only typed ItemListRow instances are handed to the controller; any other row type is
             ' ignored.
             If TypeOf (sourceRow) Is OBVEVO.Data.ItemListDS.ItemListRow Then
-                CurrentController.A(CType(sourceRow, System.Data.DataRow))
+                CurrentController.EditRow(CType(sourceRow, System.Data.DataRow))
             End If
         End Sub
 

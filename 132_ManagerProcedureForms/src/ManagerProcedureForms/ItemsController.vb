@@ -104,7 +104,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Protected Sub AddGroup()
             Try
-                If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, mProjectGroup, AppCommands.CommonEmployer.Create) Then
+                If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, mProjectGroup, AppCommands.CommonEmployer.Create) Then
                     Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
                     Exit Sub
                 End If
@@ -113,7 +113,7 @@ Namespace ManagerProcedureForms
             End Try
 
             ' The view is refreshed whatever the dialog returns. AddItem refreshes only on True.
-            MassaViewLauncher.A(CurState.ItemGroupId, Nothing, True, Nothing)
+            EstateController.ShowGroupEditor(CurState.ItemGroupId, Nothing, True, Nothing)
             ' Refresh goes back through DoCommand, so it does nothing when the Refresh command is
             ' disabled.
             DoCommand(CommandNames4.RefreshCommand)
@@ -125,7 +125,7 @@ Namespace ManagerProcedureForms
         ''' <remarks></remarks>
         Protected Sub AddItem()
             Try
-                If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, mProjectGroup, AppCommands.CommonEmployer.Create) Then
+                If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, mProjectGroup, AppCommands.CommonEmployer.Create) Then
                     Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
                     Exit Sub
                 End If
@@ -133,7 +133,7 @@ Namespace ManagerProcedureForms
                 _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
             End Try
 
-            If (MassaViewLauncher.A(True, Guid.Empty, Guid.Empty, CurState.ItemGroupId, Nothing)) Then
+            If (EstateController.ShowItemDialog(True, Guid.Empty, Guid.Empty, CurState.ItemGroupId, Nothing)) Then
                 DoCommand(CommandNames4.RefreshCommand)
             End If
         End Sub
@@ -146,7 +146,7 @@ Namespace ManagerProcedureForms
 
         Private Sub ReportWordAOTZ()
             Try
-                If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, mProjectGroup, AppCommands.CommonEmployer.Create) Then
+                If Common.g_IsProPlus AndAlso Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, mProjectGroup, AppCommands.CommonEmployer.Create) Then
                     Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
                     Exit Sub
                 End If

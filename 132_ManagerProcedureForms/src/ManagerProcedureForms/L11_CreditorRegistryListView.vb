@@ -42,8 +42,8 @@ Namespace ManagerProcedureForms
             ' The other grid is the creditor grid when this is the claim grid. Any other GridName
             ' maps to the claim grid.
             Dim primaryGridName As String = CStr(IIf(GridName = "RegistryClaim grid", "RegistryCreditor grid", "RegistryClaim grid"))
-            Dim outerSettings As USettings.SectionSettings = USettings.UserSettings.Instance.GetSafeSectionSettings(GridName, AppSession.UType)
-            Dim secondarySettings As USettings.SectionSettings = USettings.UserSettings.Instance.GetSafeSectionSettings(primaryGridName, AppSession.UType)
+            Dim outerSettings As USettings.SectionSettings = USettings.UserSettings.Instance.GetSafeSectionSettings(GridName, WorkspaceState.CachedTitle)
+            Dim secondarySettings As USettings.SectionSettings = USettings.UserSettings.Instance.GetSafeSectionSettings(primaryGridName, WorkspaceState.CachedTitle)
             If Me.ContentViewState.CurrentFilter IsNot Nothing AndAlso outerSettings.Filter IsNot Nothing Then
                 ' The filter is copied only when this grid's filter is a queue filter (its name
                 ' contains "очеред" or "за реестром"). The other grid must have no filter or a
@@ -59,7 +59,7 @@ Namespace ManagerProcedureForms
                         End If
                         ' The filter is looked up by the current filter's name under the other
                         ' grid, so both grids end up with a filter of the same name.
-                        Dim newFilterSettings As USettings.FilterSettings = USettings.UserSettings.Instance.GetSafeFilterSettings(primaryGridName, Me.ContentViewState.CurrentFilter.Name, AppSession.UType)
+                        Dim newFilterSettings As USettings.FilterSettings = USettings.UserSettings.Instance.GetSafeFilterSettings(primaryGridName, Me.ContentViewState.CurrentFilter.Name, WorkspaceState.CachedTitle)
                         secondarySettings.Filter = newFilterSettings
                         ' The list is cleared so that the other grid keeps only the params copied
                         ' below.

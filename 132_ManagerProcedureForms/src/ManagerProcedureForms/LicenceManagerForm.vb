@@ -39,7 +39,7 @@ Public Class LicenceManagerForm
             Timer1.Enabled = False
             Form_Load()
         End If
-        AppSession.OpenTraceForm()
+        WorkspaceState.LoadStatusDB()
     End Sub
 
 
@@ -50,7 +50,7 @@ Public Class LicenceManagerForm
         If Settings.Instance.AStartUpMode = StartUpMode.StartProgramAllowRetry Then
             Application.Exit()
         Else
-            AppSession.CloseTraceForm()
+            WorkspaceState.InitializeLicense()
         End If
     End Sub
 
@@ -76,7 +76,7 @@ Public Class LicenceManagerForm
         Try
             ' The form closes unless the database check passes or the database status is UpdateNeeded
             ' or NewDatabase.
-            If Not DB.CheckDatabase AndAlso AppSession.GetStatusDB(True) <> DB.StatusDB.UpdateNeeded AndAlso AppSession.GetStatusDB(True) <> DB.StatusDB.NewDatabase Then
+            If Not DB.CheckDatabase AndAlso WorkspaceState.GetStatusDB(True) <> DB.StatusDB.UpdateNeeded AndAlso WorkspaceState.GetStatusDB(True) <> DB.StatusDB.NewDatabase Then
                 Close()
                 Exit Sub
             End If
@@ -102,12 +102,12 @@ Public Class LicenceManagerForm
     Private Sub SetButtonsEnabled()
         ' New is enabled only while the status is UpdateNeeded, and in support mode only while the
         ' list is empty.
-        If AppSession.GetStatusDB(True) <> DB.StatusDB.UpdateNeeded OrElse (IsSupport AndAlso lbLicence.Items.Count > 0) Then
+        If WorkspaceState.GetStatusDB(True) <> DB.StatusDB.UpdateNeeded OrElse (IsSupport AndAlso lbLicence.Items.Count > 0) Then
             btnNew.Enabled = False
         Else
             btnNew.Enabled = True
         End If
-        btnDelete.Enabled = AppSession.GetStatusDB(True) = DB.StatusDB.UpdateNeeded
+        btnDelete.Enabled = WorkspaceState.GetStatusDB(True) = DB.StatusDB.UpdateNeeded
         bttnApplySupportKey.Enabled = lbLicence.Items.Count > 0
     End Sub
 

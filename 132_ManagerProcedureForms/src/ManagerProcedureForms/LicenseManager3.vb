@@ -64,7 +64,7 @@ Partial Public Class LicenseManager3
     Private Shared Function CreateLicenseFunctions(Optional ByVal manager As GARTARO.ServerLicense.Models.managers = Nothing, Optional ByVal withProcedures As Boolean = True) As GARTARO.ServerLicense.SLFunctions
         Dim contractNumber As String = GetContractNumber()
         Dim version As String = Application.ProductVersion
-        Dim edition As String = AppSession.ProductEdition
+        Dim edition As String = WorkspaceState.ProductEdition
         Dim functions As New GARTARO.ServerLicense.SLFunctions(edition, version, contractNumber)
         Dim snapshot As SystemInfo = LicenseManager2.CreateSnapshot(3)
         If withProcedures Then
@@ -133,10 +133,10 @@ Partial Public Class LicenseManager3
     Public Shared Function FetchLicenseFromServer() As GARTARO.ServerLicense.Models.license_response
         Dim response As New GARTARO.ServerLicense.Models.license_response
         Dim functions As GARTARO.ServerLicense.SLFunctions = CreateLicenseFunctions(Nothing, True)
-        If AppSession.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.NonRegistredCopy Then
-            AppSession.RefreshRegistrationStatus()
+        If WorkspaceState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.NonRegistredCopy Then
+            WorkspaceState.InitializeLicense()
         End If
-        Dim status As OBVEVO.WorkContext.StatusRegistred = AppSession.GetStatusRegistred
+        Dim status As OBVEVO.WorkContext.StatusRegistred = WorkspaceState.GetStatusRegistred
         Dim serverResponse As GARTARO.ServerLicense.Models.license_response = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_response)(functions.GetLicense(status.ToString(), "", "", ""))
         response.contract_number = serverResponse.contract_number
         If String.IsNullOrEmpty(serverResponse.error) Then
@@ -158,10 +158,10 @@ Partial Public Class LicenseManager3
                 Return LoadTemporaryLicense(managerName)
             End If
             Dim functions As GARTARO.ServerLicense.SLFunctions = CreateLicenseFunctions(manager, True)
-            If AppSession.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.NonRegistredCopy Then
-                AppSession.RefreshRegistrationStatus()
+            If WorkspaceState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.NonRegistredCopy Then
+                WorkspaceState.InitializeLicense()
             End If
-            Dim status As OBVEVO.WorkContext.StatusRegistred = AppSession.GetStatusRegistred
+            Dim status As OBVEVO.WorkContext.StatusRegistred = WorkspaceState.GetStatusRegistred
             Logger.Debug("Загрузка информации о лицензии..")
             Dim str As String = functions.GetLicense(status.ToString(), login, code, managerName)
             Logger.Debug("Загрузка информации о лицензии успешно завершилась.")
@@ -196,7 +196,7 @@ Partial Public Class LicenseManager3
                 LicenseManager.SaveLicense(response.license_envelope)
                 Logger.Debug("Запись информации о лицензии в файл временной лицензии успешно завершена.")
 
-                AppSession.RefreshRegistrationStatus()
+                WorkspaceState.InitializeLicense()
 
                 CheckActiveManagerCount(license.active_manager_count, managerName, Nothing)
                 'Проверка на количество активных АУ
@@ -212,8 +212,8 @@ Partial Public Class LicenseManager3
                 EnsureDatabaseId()
             End If
             RaiseEvent FinishedReceivingLicense()
-            If AppSession.GetDatabaseStatus(True) = DB.StatusDB.UpdateNeeded OrElse AppSession.GetDatabaseStatus(True) = DB.StatusDB.Ok Then
-                OBVEVO.Analytics.GoogleAnalytics.Instance().SetAttributes(AppSession.APPVersion.Version.ToString, response.contract_number, SystemBO.GetSystemTableValue("IDDATABASE", Nothing))
+            If WorkspaceState.GetStatusDB(True) = DB.StatusDB.UpdateNeeded OrElse WorkspaceState.GetStatusDB(True) = DB.StatusDB.Ok Then
+                OBVEVO.Analytics.GoogleAnalytics.Instance().SetAttributes(WorkspaceState.APPVersion.Version.ToString, response.contract_number, SystemBO.GetSystemTableValue("IDDATABASE", Nothing))
             End If
         Catch ex As Exception
             Logger.ErrorFormat("Ошибка обработки лицензии, используем временную")
@@ -749,7 +749,7 @@ Partial Public Class LicenseManager3
         If LicenseManager2.CurrentLicense.debtors_count <> 0 Then
             Alert.Warning(Form.ActiveForm, "Перенос рабочего места недоступен для вашей комплектации.")
         Else
-            If AppSession.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.IsSupported Then
+            If WorkspaceState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.IsSupported Then
                 Dim searchForm As New ManagerSearchForm2(ManagerSearchForm2.SearchMode.BlockingWorkplace, False)
                 searchForm.ShowDialog()
             Else

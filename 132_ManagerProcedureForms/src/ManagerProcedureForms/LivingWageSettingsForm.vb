@@ -12,7 +12,7 @@ Public Class LivingWageSettingsForm
         ' Asking at expense creation stays selected when no choice is saved.
         cmbSettings.SelectedIndex = 2
 
-        user = BO.UserBO.GetById(AppSession.CurrentEmployer.Id)
+        user = BO.UserBO.GetById(WorkspaceState.CurrentUser.Id)
 
         If Not user.User(0).Issettings_auto_exclude_living_wageNull Then
             ' The stored value is the list index (0 always, 1 never, 2 ask); a value outside 0–2

@@ -504,9 +504,9 @@ Namespace ManagerProcedureForms
         ''' When no owner window is given, the main form is used as the dialog owner.
         ''' </summary>
         Public Sub ShowBackgroundTasks(Optional ByVal tSpouseFolder As IWin32Window = Nothing)
-            ' The controller is bound to the current employer's Id. AppSession.CurrentEmployer
+            ' The controller is bound to the current employer's Id. WorkspaceState.CurrentUser
             ' must be set before this is called.
-            Dim tController As IBackgroudTasksController = New BackgroundTasksController(AppSession.CurrentEmployer.Id,
+            Dim tController As IBackgroudTasksController = New BackgroundTasksController(WorkspaceState.CurrentUser.Id,
                                                                                          New Global.App.Analytics.CardIndex.BackgroundTasksBridge())
 
             ' Using disposes the form once the modal dialog has closed, on both normal and
@@ -523,7 +523,7 @@ Namespace ManagerProcedureForms
                 If Not GARTARO.Data.CS.BackgroundTasks.BackgroundProcessManager.BackgroundTasksIsRunning() Then
                     ' TasksWorkerInfo carries only the author Id here, taken from the same current
                     ' employer as the controller above.
-                    GARTARO.Data.CS.BackgroundTasks.BackgroundProcessManager.DoStartBackgroundTasks(New TasksWorkerInfo() With {.AuthorId = AppSession.CurrentEmployer.Id}, tBPMan)
+                    GARTARO.Data.CS.BackgroundTasks.BackgroundProcessManager.DoStartBackgroundTasks(New TasksWorkerInfo() With {.AuthorId = WorkspaceState.CurrentUser.Id}, tBPMan)
                 End If
 
                 ' ShowDialog blocks until the user closes the window. The refresh that follows

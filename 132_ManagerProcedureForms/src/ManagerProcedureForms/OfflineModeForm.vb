@@ -18,8 +18,8 @@ Public Class OfflineModeForm
 
 	Private _error As Exception
 
-	Private _syncResult As New SyncResultControl()
-	Private _procedureSelection As New ProcedureSelectionControl()
+	Private _syncResult As New OfflineDatabaseControl()
+	Private _procedureSelection As New ProcedureSelectionStep()
 	Private _success As Boolean
 
 	'Steps
@@ -70,9 +70,9 @@ Public Class OfflineModeForm
 		' warning after the dialog has already switched steps.
 		UpdateCountReplicaBase()
 		_replica = New SyncData.AMAReplica(Settings.Instance.AConnectedDBPath, DB.g_Connection.ConnectionString, Settings.Instance.AConnectedFMRoot, cardPaths)
-		_syncResult.InitSyncWorker(_replica.WorkerCreateReplica, _replica.LoggerMerge)
+		_syncResult.Attach(_replica.WorkerCreateReplica, _replica.LoggerMerge)
 		AddHandler _replica.WorkerCreateReplica.RunWorkerCompleted, AddressOf WorCreateReplica_RunWorkerCompleted
-		AddHandler _replica.LoggerMerge.EventAppendInLog, AddressOf _syncResult.LoggerMerge_EventAppendInLog
+		AddHandler _replica.LoggerMerge.EventAppendInLog, AddressOf _syncResult.AppendLog
 	End Sub
 
 	Private Sub UpdateCountReplicaBase()

@@ -160,7 +160,7 @@ Namespace ManagerProcedureForms
         Private Function CheckIsAvailableInsert(ByVal operation As String) As Boolean
             Try
                 If OBVEVO.Common.Common.g_IsProPlus Then
-                    If Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, AMAState.ProjectGroup, operation) Then
+                    If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, operation) Then
                         OBVEVO.Common.Alert.Warning(AMAState.MainForm, PermissionChecker.NotEnoughEmplAccessLevel)
                         Return False
                     End If
@@ -456,7 +456,7 @@ Namespace ManagerProcedureForms
         Private Sub DeleteReg()
             Try
                 If OBVEVO.Common.Common.g_IsProPlus Then
-                    If Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer,
+                    If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser,
                                                                   AMAState.ProjectGroup,
                                                                   GARTARO.Common.CS.AppCommands.CommonEmployer.Delete) Then
                         OBVEVO.Common.Alert.Warning(Nothing,
@@ -507,7 +507,7 @@ Namespace ManagerProcedureForms
         Private Sub DeleteRegOrInner()
             Try
                 If OBVEVO.Common.Common.g_IsProPlus Then
-                    If Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer,
+                    If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser,
                                                                   AMAState.ProjectGroup,
                                                                   GARTARO.Common.CS.AppCommands.CommonEmployer.Delete) Then
                         OBVEVO.Common.Alert.Warning(Nothing,
@@ -566,7 +566,7 @@ Namespace ManagerProcedureForms
                 Description = String.Format("Требование кредитора {0}, размер: {1}", ClaimRow._name, ClaimRow.claim_sum)
             End If
             Dim logCtrl As New LogsController
-            logCtrl.AddLogsToRow(ClaimRow, Action, Description, AppSession.CurrentEmployer.Id, AMAState.ManProcId, False, False)
+            logCtrl.AddLogsToRow(ClaimRow, Action, Description, WorkspaceState.CurrentUser.Id, AMAState.ManProcId, False, False)
             logCtrl.SaveLogsToDB(Nothing)
         End Sub
 
@@ -574,7 +574,7 @@ Namespace ManagerProcedureForms
 
             Try
                 If OBVEVO.Common.Common.g_IsProPlus Then
-                    If Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer,
+                    If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser,
                                                                   AMAState.ProjectGroup,
                                                                   GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
                         OBVEVO.Common.Alert.Warning(Nothing,
@@ -856,7 +856,7 @@ Namespace ManagerProcedureForms
             ' Unlike CheckIsAvailableInsert, this check has no Try, so an exception goes up to the
             ' error box in DoCommand.
             If OBVEVO.Common.Common.g_IsProPlus Then
-                If Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
+                If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
                     OBVEVO.Common.Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel)
                     Exit Sub
                 End If
@@ -964,7 +964,7 @@ Namespace ManagerProcedureForms
 
             If OBVEVO.Common.Common.g_IsProPlus Then
                 Try
-                    If Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
+                    If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
                         OBVEVO.Common.Alert.Warning(AMAState.MainForm, PermissionChecker.NotEnoughEmplAccessLevel)
                         Exit Sub
                     End If
@@ -1022,7 +1022,7 @@ Namespace ManagerProcedureForms
                         ClaimMoved = CreditorClaimBO.MoveClaimToOtherQueueWithReason(
                             ClaimRow,
                             AMAState.ManProcId,
-                            AppSession.CurrentEmployer.Id,
+                            WorkspaceState.CurrentUser.Id,
                             bdr.ReasonMove,
                             bdr.ReasonIncludeDate,
                             DestQueue,
@@ -1041,7 +1041,7 @@ Namespace ManagerProcedureForms
                                     If CreditorClaimBO.MoveClaimToOtherQueueWithReason(
                                         groupRow,
                                         AMAState.ManProcId,
-                                        AppSession.CurrentEmployer.Id,
+                                        WorkspaceState.CurrentUser.Id,
                                         bdr.ReasonMove,
                                         bdr.ReasonIncludeDate,
                                         DestQueue,

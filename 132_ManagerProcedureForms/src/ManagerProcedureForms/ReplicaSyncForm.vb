@@ -7,7 +7,7 @@ Partial Public Class ReplicaSyncForm
     Private _error As Exception
     Private _replica As GALRIRIX.SyncData.Replica
     Private _synchronized As Boolean
-    Dim _logView As New S6
+    Dim _logView As New ReplicaSyncControl
 
     Dim _dbFolder As String
     Dim _backupFolder As String
@@ -78,9 +78,9 @@ Partial Public Class ReplicaSyncForm
 
         _replica = New GALRIRIX.SyncData.AMAReplica(OBVEVO.Common.Settings.Instance.ADBPath, connectionString, OBVEVO.Common.Settings.Instance.AFMRoot, documentFolders)
 
-        _logView.V(_replica.WorkerMerge, _replica.LoggerMerge)
+        _logView.Attach(_replica.WorkerMerge, _replica.LoggerMerge)
         AddHandler _replica.WorkerMerge.RunWorkerCompleted, AddressOf WorkerMerge_RunWorkerCompleted
-        AddHandler _replica.LoggerMerge.EventAppendInLog, AddressOf _logView.v
+        AddHandler _replica.LoggerMerge.EventAppendInLog, AddressOf _logView.AppendLog
     End Sub
 
     Private Function GetDocumentFolders(ByVal rootPath As String) As String()
@@ -178,7 +178,7 @@ Partial Public Class ReplicaSyncForm
             File.Copy(sourcePath, backupPath)
         Catch ex As Exception
             ' backupPath is still empty if the failure came before Path.Combine.
-            _logView.v(String.Format("Ошибка при копировании старой базы в папку «Резервные копии» '{0}'", backupPath))
+            _logView.AppendLog(String.Format("Ошибка при копировании старой базы в папку «Резервные копии» '{0}'", backupPath))
         End Try
 
 

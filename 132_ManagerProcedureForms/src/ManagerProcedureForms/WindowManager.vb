@@ -103,18 +103,18 @@ Public Class WindowManager
                  OrElse ManagerProcedureListDataTable.ManagerProcedure(0).p_parent_id.Equals(OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization)) Then
                         'массовая рассылка по доверенностям
                         PersonalItemController.CreateInstance(_currentFolder.View)
-                        ' Leaving here keeps the meeting-based MassaViewLauncher below from also
+                        ' Leaving here keeps the meeting-based EstateController below from also
                         ' being created.
                         Exit Sub
                     End If
                 End If
                 'массовая рассылка по собранию
-                MassaViewLauncher.Create(_currentFolder.View)
+                EstateController.Initialize(_currentFolder.View)
             Case "MassaAllSectionByGroup"
                 ' Массовая рассылка задачами
-                MassaViewLauncher.Create(_currentFolder.View)
+                EstateController.Initialize(_currentFolder.View)
             Case "MassaAllSectionByList"
-                MassaViewLauncher.Create(_currentFolder.View)
+                EstateController.Initialize(_currentFolder.View)
             Case "MassaDeptorsPropertySection"
                 MassaDeptorsPropertyController.Create(_currentFolder.View)
             Case "FASection"

@@ -18,7 +18,7 @@ Public Class WorkModeDialog
 		_isLoaded = True
 
 		'Состояние базы данных
-		If AppSession.GetStateDB(True) <> OBVEVO.Data.DB.StatusDB.NewDatabase Then
+		If WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.NewDatabase Then
 			btnRegistration.Enabled = False
 		End If
 

@@ -191,7 +191,7 @@ Public Class RepresentativesController
             ' error is shown and nothing is added.
             If (Common.g_IsProPlus) Then
                 Dim assemblyProjectGroup = ProjectGroupController.Instance.GetByManProcId(Me.Parent.ManProcId, Nothing)
-                If Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, assemblyProjectGroup, AppCommands.CommonEmployer.Create) Then
+                If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, assemblyProjectGroup, AppCommands.CommonEmployer.Create) Then
                     Warning(Parent, PermissionChecker.NotEnoughAccessLevel())
                     Return
                 End If
@@ -226,7 +226,7 @@ Public Class RepresentativesController
         Try
             If (Common.g_IsProPlus) Then
                 Dim assemblyProjectGroup = ProjectGroupController.Instance.GetByManProcId(repr.manproc_id, Nothing)
-                If Not PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, assemblyProjectGroup, AppCommands.CommonEmployer.Delete) Then
+                If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, assemblyProjectGroup, AppCommands.CommonEmployer.Delete) Then
                     Warning(Parent, PermissionChecker.NotEnoughAccessLevel())
                     Return
                 End If

@@ -14,7 +14,7 @@ Namespace OBVEVO
         Private Shared _opLog As ILog = OptimizationLog.Log
         Protected Shared Property _log As ILog = log4net.LogManager.GetLogger(GetType(ElectrSKController))
         Private ReadOnly _successCode As Integer
-        Private _module As resk.Module
+        Private _module As welrinix.Module
         Public Shared Sub Init(view As IView, datamartSender As IDatamartSender)
             _Instance = New ElectrSKController(view, datamartSender)
         End Sub
@@ -23,7 +23,7 @@ Namespace OBVEVO
             _Instance = Me
             _log = log4net.LogManager.GetLogger(Me.GetType)
             _successCode = 200
-            _module = New resk.binded.Module(DB.g_Connection.ConnectionString, datamartSender)
+            _module = New welrinix.binded.Module(DB.g_Connection.ConnectionString, datamartSender)
         End Sub
 
         Private Shared _Instance As ElectrSKController = Nothing

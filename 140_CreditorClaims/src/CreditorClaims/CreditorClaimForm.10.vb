@@ -361,7 +361,7 @@ Partial Public Class CreditorClaimForm
     End Function
 
     Public Sub InitAjaxHelper(troller As Object) Implements IExternalCreditor.ajax
-        Dim ajaxHelper = New CreditorAjaxHelper(UcCreditor1.aee, troller)
+        Dim ajaxHelper = New CreditorAjaxHelper(UcCreditor1._browser, troller)
         ' Focus moves to the ruble box only when the flag is set at the time the page calls this.
         If ShouldFocusRubBox Then
             txtClaimSumRub.Select()

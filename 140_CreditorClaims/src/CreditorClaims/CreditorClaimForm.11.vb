@@ -75,7 +75,7 @@ Partial Public Class CreditorClaimForm
             If New ContactEditForm(id).ShowDialog() = Windows.Forms.DialogResult.OK AndAlso Not IsCoOwnerEdit Then
                 ContactId = id
 
-                UcCreditor1.InitiliazeContentByDadata()
+                UcCreditor1.NavigateToIndex()
 
                 ' The contact is re-read after the dialog so the caption shows the edited name:
                 ' the short name if present, else the full name.

@@ -89,7 +89,7 @@ Partial Class CreditorClaimForm
         Me.lblIncludeReason = New System.Windows.Forms.Label
         Me.dateIncludeReason = New OBVEVO.Common.DatePicker
         Me.tbpCreditor = New System.Windows.Forms.TabPage
-        Me.UcCreditor1 = New CreditorControl
+        Me.UcCreditor1 = New ManagerProcedureForms.CreditorBrowserControl
         Me.tbpHistory = New System.Windows.Forms.TabPage
         Me.dgvHist = New System.Windows.Forms.DataGridView
         Me.numberLineCol = New System.Windows.Forms.DataGridViewTextBoxColumn

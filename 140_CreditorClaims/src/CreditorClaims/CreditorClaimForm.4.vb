@@ -520,10 +520,10 @@ Partial Public Class CreditorClaimForm
             ' The creditor panel is loaded only when editing the main creditor, not a co-owner.
             If Not IsCoOwnerEdit Then
 
-                UcCreditor1.aee.ObjectForScripting = Me
+                UcCreditor1._browser.ObjectForScripting = Me
                 UcCreditor1.PathToIndex = PathHelper.RegistryIndex
 
-                UcCreditor1.LoadData()
+                UcCreditor1.NavigateToIndex()
 
             End If
             If CurrentQueue = ProcessingQueue.Queue3_3 Then
@@ -800,7 +800,7 @@ Partial Public Class CreditorClaimForm
 
         If Not IsCoOwnerEdit Then
             ContactId = contact_row.contact_id
-            UcCreditor1.LoadData()
+            UcCreditor1.NavigateToIndex()
         End If
 
         lblMainCreditorName.Text = linkCreditor.txtText.Text & " - "

@@ -24,7 +24,7 @@ Partial Class CreditorClaimForm
     Friend WithEvents txtComment As System.Windows.Forms.TextBox
     Friend WithEvents tbpCreditor As System.Windows.Forms.TabPage
     Friend WithEvents linkEditContact As System.Windows.Forms.LinkLabel
-    Friend WithEvents UcCreditor1 As CreditorControl
+    Friend WithEvents UcCreditor1 As ManagerProcedureForms.CreditorBrowserControl
     Friend WithEvents pawnCommitmentElementHost As System.Windows.Forms.Integration.ElementHost
     Friend WithEvents btnAddCurrentCreditorClaim As System.Windows.Forms.Button
     Friend WithEvents lblDateIncludeReason As System.Windows.Forms.Label

@@ -52,7 +52,7 @@ Partial Class CreditorClaimForm2
         Me.txtClaim = New System.Windows.Forms.TextBox
         Me.lblClaim = New System.Windows.Forms.Label
         Me.tbpCreditor = New System.Windows.Forms.TabPage
-        Me.UcCreditor1 = New Global.CreditorControl
+        Me.UcCreditor1 = New ManagerProcedureForms.CreditorBrowserControl
         Me.tbpHistory = New System.Windows.Forms.TabPage
         Me.ctlHistoryGrid = New SingleClickDataGrid
         Me.ctlToolBar = New System.Windows.Forms.ToolBar

@@ -114,9 +114,9 @@ Partial Public Class CreditorClaimForm2
 
             pvCreditor.ValidMessage = "Поле не может быть пустым"
 
-            UcCreditor1.Controller.ObjectForScripting = Me
+            UcCreditor1._browser.ObjectForScripting = Me
             UcCreditor1.PathToIndex = OBVEVO.WebForms.Helpers.PathHelper.RegistryIndex
-            UcCreditor1.LoadItemData()
+            UcCreditor1.NavigateToIndex()
         Catch ex As Exception
             Alert.ShowErrorBox(ex)
             Me.Close()
@@ -216,7 +216,7 @@ Partial Public Class CreditorClaimForm2
         RefreshCreditorState()
         _contactId = contact.contact_id
         LoadCreditor()
-        UcCreditor1.LoadItemData()
+        UcCreditor1.NavigateToIndex()
         lblMainCreditorName.Text = linkCreditor.txtText.Text & " - "
     End Sub
 

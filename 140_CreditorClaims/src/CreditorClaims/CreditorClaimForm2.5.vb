@@ -208,7 +208,7 @@ Partial Public Class CreditorClaimForm2 : Inherits System.Windows.Forms.Form
     End Function
 
     Public Sub CreateAjaxHelper(ByVal controller As Object) Implements IExternalCreditor.ajax
-        Dim ajaxHelper = New CreditorAjaxHelper(Me.UcCreditor1.aee, controller)
+        Dim ajaxHelper = New CreditorAjaxHelper(Me.UcCreditor1._browser, controller)
     End Sub
 
     Public Function FindBank(query As String) As String Implements IExternalCreditor.FindBank
@@ -710,7 +710,7 @@ Partial Public Class CreditorClaimForm2 : Inherits System.Windows.Forms.Form
                 ' edited.
                 _contactId = guid1
                 LoadCreditor()
-                UcCreditor1.mdd()
+                UcCreditor1.NavigateToIndex()
                 ' The picker text is refreshed from the database, with the short name preferred
                 ' over the full name.
                 Dim contact As ContactDS.ContactRow = OBVEVO.Data.BO.ContactBO.GetById(_contactId, Nothing).Contact(0)

@@ -43,7 +43,7 @@ Partial Class CreditorClaimForm2
     Friend WithEvents txtComment As System.Windows.Forms.TextBox
     Friend WithEvents tbpCreditor As System.Windows.Forms.TabPage
     Friend WithEvents linkEditContact As System.Windows.Forms.LinkLabel
-    Friend WithEvents UcCreditor1 As CreditorControl
+    Friend WithEvents UcCreditor1 As ManagerProcedureForms.CreditorBrowserControl
     Friend WithEvents lblDateIncludeReason As System.Windows.Forms.Label
     Friend WithEvents txtDateIncludeReason As System.Windows.Forms.MaskedTextBox
     Friend WithEvents lblClaimProcedure As System.Windows.Forms.Label

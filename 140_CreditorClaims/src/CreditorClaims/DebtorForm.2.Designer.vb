@@ -42,7 +42,7 @@ Partial Class DebtorForm
         Me.txtFormulationExample = New System.Windows.Forms.TextBox()
         Me.lblFormulationExample = New System.Windows.Forms.Label()
         Me.tabPropsPhysical = New System.Windows.Forms.TabPage()
-        Me.UcPhysicalProps1 = New PhysicalPropsControl()
+        Me.UcPhysicalProps1 = New ManagerProcedureForms.DebtorBrowserControl()
         Me.tabPropsGeneralPhysical = New System.Windows.Forms.TabPage()
         Me.lnkAll = New System.Windows.Forms.LinkLabel()
         Me.Panel4 = New System.Windows.Forms.Panel()

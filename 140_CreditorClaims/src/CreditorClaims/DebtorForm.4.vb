@@ -219,9 +219,9 @@ Partial Public Class DebtorForm
             ApplyAddressLabels() 'изменяем текст в зависимости от физики или юрики
 
             If _flagSecond Then 'если должник - физическое лицо, изменяем необходимые надписи в GUI
-                UcPhysicalProps1.Browser.ObjectForScripting = Me
+                UcPhysicalProps1._browser.ObjectForScripting = Me
                 UcPhysicalProps1.PathToIndex = PathHelper.DebtorIndex
-                UcPhysicalProps1.InitializeControl()
+                UcPhysicalProps1.NavigateToIndex()
                 btnExtractFromEGRUL.Visible = False
 
                 ' A null or empty json column leaves _debtorPhysicalModel as Nothing.

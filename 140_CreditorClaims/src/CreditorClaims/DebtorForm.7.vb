@@ -385,7 +385,7 @@ Namespace CreditorClaims
         End Function
 
         Public Sub InitAjaxHelper(ByVal s As Object) Implements IExternalDebtor.ajax
-            Dim helper As DebtorAjaxHelper = New DebtorAjaxHelper(UcPhysicalProps1.Browser, s)
+            Dim helper As DebtorAjaxHelper = New DebtorAjaxHelper(UcPhysicalProps1._browser, s)
         End Sub
 
         Public Function GetDebtorSex() As String Implements IExternalDebtor.GetDebtorSex
@@ -446,7 +446,7 @@ Namespace CreditorClaims
             ' The packet dialog can change spouses and dependents, so both the row and the
             ' embedded physical props view are reloaded.
             LoadDebtor2()
-            UcPhysicalProps1.ReloadForm()
+            UcPhysicalProps1.NavigateToIndex()
 
             ' If ValidateForm reported nothing to save, the card closes once the packet dialog
             ' returns. Otherwise it stays open with reloaded data.

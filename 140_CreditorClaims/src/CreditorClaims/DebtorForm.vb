@@ -35,7 +35,7 @@ Partial Public Class DebtorForm
     Friend WithEvents txtFormulationExample As System.Windows.Forms.TextBox
     Friend WithEvents lblFormulationExample As System.Windows.Forms.Label
     Friend WithEvents tabPropsPhysical As System.Windows.Forms.TabPage
-    Friend WithEvents UcPhysicalProps1 As PhysicalPropsControl
+    Friend WithEvents UcPhysicalProps1 As ManagerProcedureForms.DebtorBrowserControl
     Friend WithEvents tabPropsGeneralPhysical As System.Windows.Forms.TabPage
     Friend WithEvents mtbPhysicalSNILS As System.Windows.Forms.MaskedTextBox
     Friend WithEvents tbPhysicalPlaceBirth As System.Windows.Forms.TextBox

@@ -67,6 +67,16 @@ Public Class ExtBrowserControl
         End Set
     End Property
 
+    ''' <summary>The page to load, as text: the address LinkSite holds.</summary>
+    Public Property URL As String
+        Get
+            Return If(_linkSite Is Nothing, Nothing, _linkSite.OriginalString)
+        End Get
+        Set(value As String)
+            _linkSite = New Uri(value)
+        End Set
+    End Property
+
     Private _statusIndent As Integer = 14
 
     Public Overrides Sub LoadData()

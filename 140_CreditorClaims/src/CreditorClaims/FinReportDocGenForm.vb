@@ -10,7 +10,7 @@ Public Partial Class FinReportDocGenForm
 #Region " Поля "
 
     Private ReadOnly _backButtonColor As Color
-    Private ReadOnly _generator As ProcedureDocuments
+    Private ReadOnly _generator As ManagerProcedureForms.ProcedureDocumentCoordinator
 
     Private _formProgressBar As FormProgressBar = Nothing
     Private processId As Guid
@@ -33,7 +33,7 @@ Public Partial Class FinReportDocGenForm
     ' CMCP-747
     Public Sub New(ByVal projectProPersonId As Guid, dificationId As Guid, Optional ByVal showManagerView As Boolean = False)
         Me.processId = projectProPersonId
-        Me._generator = New ProcedureDocuments(projectProPersonId, dificationId, Me)
+        Me._generator = New ManagerProcedureForms.ProcedureDocumentCoordinator(projectProPersonId, dificationId, Me)
         Me.InitializeComponent()
 
         Me.InitializeForm()
@@ -47,7 +47,7 @@ Public Partial Class FinReportDocGenForm
 
         ' The signature box is enabled only when a sign image exists. Hiding it above does not
         ' clear Checked, so a hidden box can still pass true to Generate.
-        If Me._generator.HasSignImage Then
+        If Me._generator.HasManagerSignature Then
             Me.cbShowManagerSign.Enabled = True
             Me.cbShowManagerSign.Checked = True
         Else
@@ -164,12 +164,12 @@ Public Partial Class FinReportDocGenForm
         Try
             Dim reportDate As Date = Date.Now
             Date.TryParse(Me.mtbReportDate.Text, reportDate)
-            generator = Me._generator.CreateGenerator(reportDate)
+            generator = Me._generator.CreateDocumentGenerator(reportDate)
 
             AddHandler generator.DocumentGeneratorInit, AddressOf GenerationInit
             AddHandler generator.DocumentGeneratorStep, AddressOf GenerationStep
 
-            Me._generator.Generate(generator, Me.cbSaveToFM.Checked, Me.cbAddToMailOut.Checked, Me.cbShowManagerSign.Checked)
+            Me._generator.GenerateAndOpenDocument(generator, Me.cbSaveToFM.Checked, Me.cbAddToMailOut.Checked, Me.cbShowManagerSign.Checked)
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Catch _Ex As Exception
             Alert.ShowErrorBox(_Ex)

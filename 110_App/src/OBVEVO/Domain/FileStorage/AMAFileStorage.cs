@@ -1,7 +1,7 @@
 namespace OBVEVO.Domain.FileStorage
 {
 	/// <summary>
-	/// Values are implicit, from Photo 0 to ReportTemplate 20, and CreditorMeeting is 12. Inserting
+	/// Values are implicit, from Photo 0 to ProcedureReports 23, and CreditorMeeting is 12. Inserting
 	/// a member shifts every later number.
 	/// </summary>
 	public enum AMAFileStorage
@@ -32,6 +32,10 @@ namespace OBVEVO.Domain.FileStorage
 		[AMAFileStorageAttribute("Утвержденные отчеты")] ApprovedReport,
 		[AMAFileStorageAttribute("Вложения")] Attachment,
 		[AMAFileStorageAttribute("Отчеты_кредиторам")] PacketReport,
-		[AMAFileStorageAttribute("Шаблоны_отчетов")] ReportTemplate
+		[AMAFileStorageAttribute("Шаблоны_отчетов")] ReportTemplate,
+		// The report folder as the AU report preview (temporary copy, default name) and the packet reports name it
+		[AMAFileStorageAttribute("Отчеты")] TempReportStore,
+		[AMAFileStorageAttribute("Отчеты")] DefaultReportFolder,
+		[AMAFileStorageAttribute("Отчеты")] ProcedureReports
 	}
 }
