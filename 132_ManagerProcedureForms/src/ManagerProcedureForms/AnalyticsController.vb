@@ -561,7 +561,7 @@ Public Class AnalyticsController
     Private Sub PreviewView_RequestHasBeenSent(ByVal sender As Object, ByVal arg As Integer)
         ' Starts the query check task at once so the newly sent request's status is polled without
         ' waiting.
-        TaskScheduler.Instance.TaskCheckQueries.RunNow()
+        Global.CreditorClaims.TaskScheduler.Instance.TaskCheckQueries.RunNow()
 
         Dim view = CType(sender, RequestBrowser)
         AMAState.MainForm.pnlRightBottom.Controls.Remove(view)
@@ -674,7 +674,7 @@ Public Class AnalyticsController
     ''' </summary>
     Private Sub btnAnalyticsAut_click()
 
-        Dim ds As ManagerDS = ManagerBO.GetById(Global.WorkspaceState.CurrentManagerId)
+        Dim ds As ManagerDS = ManagerBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId)
         If ds.Manager.Count > 0 Then
             Dim managerRow As ManagerDS.ManagerRow = ds.Manager(0)
             'email заполняется из Содержания менеджера этим уже занимается модуль аналитики
@@ -716,7 +716,7 @@ Public Class AnalyticsController
     ''' </summary>
     Private Sub UpdateContactDataFromManager()
 
-        Dim ds As ManagerDS = ManagerBO.GetById(Global.WorkspaceState.CurrentManagerId)
+        Dim ds As ManagerDS = ManagerBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId)
         If ds.Manager.Count > 0 Then
             Dim managerRow As ManagerDS.ManagerRow = ds.Manager(0)
 
