@@ -334,7 +334,7 @@ Public Class ReportPreviewBridge
             Dim file = CreateWordFile(printParams.Template, printParams.ManProcId)
 
             'Полный путь отчета
-            Dim newPath = IO.Path.Combine(IO.Path.Combine(GetProcedureFolderPath(printParams.ManProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.ОтчётАУ)), SetFileName(printParams.ManProcId) & ".doc")
+            Dim newPath = IO.Path.Combine(IO.Path.Combine(GetProcedureFolderPath(printParams.ManProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.Report)), SetFileName(printParams.ManProcId) & ".doc")
             'Удаляем существующий, если потребуется
             If IO.File.Exists(newPath) Then
                 IO.File.Delete(newPath)
@@ -373,7 +373,7 @@ Public Class ReportPreviewBridge
     End Function
 
     Public Function CreateBackup(report As OBVEVO.Domain.MassReport.Report) As Boolean Implements GARTARO.MassReport.Interfaces.IReportPreviewBridge.CreateBackup
-        Dim reportFolderPath = IO.Path.Combine(GetProcedureFolderPath(report.ManProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.ОтчётАУ))
+        Dim reportFolderPath = IO.Path.Combine(GetProcedureFolderPath(report.ManProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.Report))
 
         Dim reportPath = IO.Path.Combine(reportFolderPath, String.Concat(report.FileName, ".doc"))
         Dim backupCreated = False
@@ -405,7 +405,7 @@ Public Class ReportPreviewBridge
     End Function
 
     Public Sub ChangeDocumentEditability(report As OBVEVO.Domain.MassReport.Report, isEditable As Boolean) Implements GARTARO.MassReport.Interfaces.IReportPreviewBridge.ChangeDocumentEditability
-        Dim reportFolderPath = IO.Path.Combine(GetProcedureFolderPath(report.ManProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.ОтчётАУ))
+        Dim reportFolderPath = IO.Path.Combine(GetProcedureFolderPath(report.ManProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.Report))
         Dim reportPath = IO.Path.Combine(reportFolderPath, report.FileName & ".doc")
         Try
             If IO.File.Exists(reportPath) Then
@@ -507,7 +507,7 @@ Public Class ReportPreviewBridge
     Public Function OpenAttachedDocsForm(report As OBVEVO.Domain.MassReport.Report, owner As IWin32Window) As Boolean Implements GARTARO.MassReport.Interfaces.IReportPreviewBridge.OpenAttachedDocsForm
         Try
             Dim dao = New GARTARO.MassReport.Data.MassReportDAO(OBVEVO.Data.DB.g_Connection)
-            Dim folderPath = IO.Path.Combine(GetProcedureFolderPath(report.ManProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.ПриложенныеДокументыАУ))
+            Dim folderPath = IO.Path.Combine(GetProcedureFolderPath(report.ManProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.Attachment))
             Dim controller = New GARTARO.MassReport.Core.Controllers.AttachedDocsArbitrController(Me, dao, WorkspaceState.CurrentUser.Id, folderPath)
             Dim factory = New GARTARO.MassReport.Forms.FormAttachedDocsArbitrFactory(controller)
             Using form = factory.Create(report)
@@ -723,7 +723,7 @@ Public Class ReportPreviewBridge
         Dim wordFilePath As String = String.Empty
         Try
             'Путь до папки AMTempFiles
-            Dim tmpPath = IO.Path.Combine(IO.Path.GetTempPath(), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.ОтчётАУ))
+            Dim tmpPath = IO.Path.Combine(IO.Path.GetTempPath(), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.Report))
             If Not IO.Directory.Exists(tmpPath) Then
                 IO.Directory.CreateDirectory(tmpPath)
             End If
@@ -732,7 +732,7 @@ Public Class ReportPreviewBridge
             End If
 
             'Путь до папки процедуры
-            Dim procedureFolder = IO.Path.Combine(GetProcedureFolderPath(manProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.ОтчётАУ))
+            Dim procedureFolder = IO.Path.Combine(GetProcedureFolderPath(manProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.Report))
 
             If Not IO.Directory.Exists(procedureFolder) Then
                 IO.Directory.CreateDirectory(procedureFolder)

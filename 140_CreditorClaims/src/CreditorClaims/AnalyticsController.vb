@@ -411,7 +411,7 @@ Public Class AnalyticsController
     End Sub
 
     Private Sub View_RequestHasBeenSent(sender As Object, code As Integer)
-        TaskScheduler.Instance.TaskCheckQueries.CheckNewMessage()
+        TaskScheduler.Instance.TaskCheckQueries.RunNow()
         Dim AQ As RequestBrowser = DirectCast(sender, RequestBrowser)
         ' The sent view is removed and disposed, and the hidden first control is shown again.
         AMAState.MainForm.pnlRightBottom.Controls.Remove(AQ)
