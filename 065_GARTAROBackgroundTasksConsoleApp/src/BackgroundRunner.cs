@@ -58,6 +58,9 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 			mainController = new BackgroundRunnerController { SendJsonEvent = SendJsonEvent };
 			_taskQueue = new BlockingCollection<BackgroundTasksInfo>();
 			_cts = new CancellationTokenSource();
+			// The report jobs read procedures, debtors and managers through OBVEVO.Data, whose
+			// table adapters work on DB.g_Connection; it is opened from the same settings.
+			OBVEVO.Data.DB.OpenDatabaseConnectionBySettingsConfig(false);
 		}
 
 		#endregion

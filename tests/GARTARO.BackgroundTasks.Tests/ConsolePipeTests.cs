@@ -11,6 +11,8 @@ using GARTARO.BackgroundTasks.DAO;
 using Newtonsoft.Json;
 using OBVEVO.Domain.BackgroundTasks;
 using OBVEVO.Domain.BackgroundTasks.Operation;
+using OBVEVO.Domain.MassReport;
+using OBVEVO.SharpUtils;
 using Xunit;
 
 /// <summary>
@@ -29,18 +31,12 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
     static void Send(StreamWriter writer, BackgroundTasksPipeEventType eventType, object payload) =>
         writer.WriteLine(JsonConvert.SerializeObject(new BackgroundTasksPipeMessage { EventType = eventType, JsonPayload = JsonConvert.SerializeObject(payload) }));
 
-    [Fact]
-    public async Task Console_runs_the_authors_queued_task_and_reports_each_status_over_the_pipe_until_shut_down()
+    /// <summary>
+    /// Starts the console, hands it the author's tasks over the pipe and returns the statuses the
+    /// runner sent for the task, up to Completed or Error; then shuts the console down.
+    /// </summary>
+    static async Task<TaskCurrentStatusType[]> RunConsole(Guid author, Guid taskId)
     {
-        var author = Guid.NewGuid();
-        var report = new GenerationReportAU
-        {
-            ManagerProcedures = new Dictionary<Guid, ManagerProcedureInfo> { { Guid.NewGuid(), new ManagerProcedureInfo() } },
-            ReportDate = new DateTime(2024, 6, 30)
-        };
-        var task = BackgroundTasksController.NewInfoForGenerationReportAU(author, report);
-        BackgroundTasksDAO.DoInsert(task);
-
         var console = Process.Start(new ProcessStartInfo("mono", "AMA.BackgroundTasks.ConsoleApp.exe")
         {
             WorkingDirectory = AppContext.BaseDirectory,
@@ -69,16 +65,13 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
                     Assert.True(await Task.WhenAny(line, Task.Delay(60000)) == line, "no message from the console");
                     var message = JsonConvert.DeserializeObject<BackgroundTasksPipeMessage>(await line);
                     var info = JsonConvert.DeserializeObject<BackgroundTasksInfo>(message.JsonPayload);
-                    if (message.EventType == BackgroundTasksPipeEventType.UpdateViewForNewData && info.Id == task.Id)
+                    if (message.EventType == BackgroundTasksPipeEventType.UpdateViewForNewData && info.Id == taskId)
                         statuses.Add(info.TaskCurrentStatus);
                 }
 
-                // The procedure is not in the database, so no report is made and the task ends in error.
-                Assert.Equal(new[] { TaskCurrentStatusType.Executing, TaskCurrentStatusType.Error }, statuses.Distinct().ToArray());
-                Assert.Equal(TaskCurrentStatusType.Error, BackgroundTasksDAO.GetById(task.Id).TaskCurrentStatus);
-
                 Send(writer, BackgroundTasksPipeEventType.Shutdown, null);
                 Assert.True(console.WaitForExit(15000), "the console did not exit on Shutdown");
+                return statuses.Distinct().ToArray();
             }
         }
         finally
@@ -86,5 +79,87 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
             if (!console.HasExited)
                 console.Kill();
         }
+    }
+
+    static BackgroundTasksInfo Queue(Guid author, TaskOperationType type, Guid manProcId, ReportStatus target = ReportStatus.None)
+    {
+        var report = new GenerationReportAU
+        {
+            ManagerProcedures = new Dictionary<Guid, ManagerProcedureInfo> { { manProcId, new ManagerProcedureInfo { ManProcId = manProcId } } },
+            ReportDate = DateTime.Now,
+            AssignedReportStatus = target
+        };
+        var task = BackgroundTasksController.NewInfo(author, type, report);
+        BackgroundTasksDAO.DoInsert(task);
+        return task;
+    }
+
+    /// <summary>A personal bankruptcy (property realisation) of a person, as the mass report lists them.</summary>
+    Guid PersonalProcedure()
+    {
+        var manager = Guid.NewGuid();
+        _db.Insert("Manager", ("manager_id", manager), ("firstname", "Пётр"), ("lastname", "Сидоров"), ("middlename", "Ильич"),
+            ("default_post_address", 2), ("c_address", "Москва, а/я 1"));
+        var manproc = _db.Procedure(manager, "Иванов Иван Иванович", 10);
+        using (var conn = _db.Open())
+        using (var cmd = conn.CreateCommand())
+        {
+            cmd.CommandText = "UPDATE Deptor SET category = 'Физическое лицо', first_name = 'Иван', last_name = 'Иванов', middle_name = 'Иванович', fullname = 'Иванов Иван Иванович', deregistred = false, sex = true, " +
+                "post_index = '101000', region1 = 'Москва', city = 'Москва', a_address = 'ул. Тверская, 1', post_index2 = '101000', region2 = 'Москва', city2 = 'Москва', a_address2 = 'ул. Тверская, 1'" +
+                " WHERE deptor_id = (SELECT deptor_id FROM ManagerProcedure WHERE manproc_id = @p)";
+            cmd.Parameters.AddWithValue("p", manproc);
+            cmd.ExecuteNonQuery();
+            cmd.CommandText = "UPDATE ManagerProcedure SET manager_email = 'au@example.test', contact_id = @p, assigned_manager_date = procedure_start, beginFoundation = 0, appeals = '[]', measure = '[]', registry_report_data = '{}', is_iomanager = false WHERE manproc_id = @p";
+            cmd.ExecuteNonQuery();
+        }
+        return manproc;
+    }
+
+    [Fact]
+    public async Task Generation_job_ends_in_error_when_no_procedure_of_the_task_is_in_the_database()
+    {
+        var author = Guid.NewGuid();
+        var task = Queue(author, TaskOperationType.GenerationReportAU, Guid.NewGuid());
+
+        Assert.Equal(new[] { TaskCurrentStatusType.Executing, TaskCurrentStatusType.Error }, await RunConsole(author, task.Id));
+        Assert.Equal(TaskCurrentStatusType.Error, BackgroundTasksDAO.GetById(task.Id).TaskCurrentStatus);
+    }
+
+    [Fact]
+    public async Task Generation_job_makes_the_procedures_Word_report_and_stores_it_for_editing()
+    {
+        // The report template script, as the program's html folder holds it beside the console.
+        var scripts = Path.Combine(AppContext.BaseDirectory, "html", "Forms", "BackgroundTasks", "scripts");
+        Directory.CreateDirectory(scripts);
+        File.WriteAllText(Path.Combine(scripts, "managerReportAU.js"), "define([], function() { return { GetReportAuTemplateData: function(data) {" +
+            " return '<html><head><style></style></head><body><p>' + data.reportModel.Должник.Наименование + '</p></body></html>'; } }; });");
+        // The file store the report is saved in (FMPATH of settings.config).
+        var store = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), _db.Name + "_fm")).FullName;
+        var settings = Path.Combine(Environment.GetEnvironmentVariable("APPDATA"), "EvvoTo", "AMA", "settings.config");
+        File.WriteAllText(settings, File.ReadAllText(settings).Replace("</Settings>", "<FMPATH>" + store + "</FMPATH></Settings>"));
+        var author = Guid.NewGuid();
+        var manproc = PersonalProcedure();
+        var task = Queue(author, TaskOperationType.GenerationReportAU, manproc);
+
+        Assert.Equal(new[] { TaskCurrentStatusType.Executing, TaskCurrentStatusType.Completed }, await RunConsole(author, task.Id));
+        var fileName = (string)_db.Scalar("SELECT file_name FROM Report WHERE manproc_id = @p AND status = '1'", ("p", manproc));
+        Assert.EndsWith("кв_Иванов_ИИ_РИ", fileName);
+        Assert.Single(Directory.GetFiles(store, fileName + ".doc", SearchOption.AllDirectories));
+    }
+
+    [Fact]
+    public async Task Sending_job_takes_the_quarters_stored_report_step_by_step_to_the_assigned_status()
+    {
+        var author = Guid.NewGuid();
+        var manproc = PersonalProcedure();
+        var quarter = QuarterHelper.GetQuarterByDate(DateTime.Now);
+        _db.Insert("Report", ("manproc_id", manproc), ("period_start_date", quarter.StartDate), ("period_end_date", quarter.EndDate),
+            ("status", "1"), ("stored_date", quarter.StartDate), ("file_name", "2024_1кв_Иванов_ИИ_РИ"), ("attachments", "[]"));
+        var task = Queue(author, TaskOperationType.SendingReportToCreditorsViaEmail, manproc, ReportStatus.Sent);
+
+        Assert.Equal(new[] { TaskCurrentStatusType.Executing, TaskCurrentStatusType.Completed }, await RunConsole(author, task.Id));
+        // Ready, Approved and Sent each leave their date on the way.
+        Assert.Equal(1L, _db.Scalar("SELECT count(*) FROM Report WHERE manproc_id = @p AND status = '4' AND ready_date IS NOT NULL" +
+            " AND approve_date IS NOT NULL AND sent_date IS NOT NULL AND creditor_sent_date IS NULL", ("p", manproc)));
     }
 }

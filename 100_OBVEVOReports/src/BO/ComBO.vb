@@ -646,7 +646,7 @@ Public Class ComBO
                 Catch
                 End Try
 
-                If doc IsNot Nothing Then
+                If doc IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(doc) Then
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(doc)
                 End If
                 doc = Nothing

@@ -1917,3 +1917,11 @@ CREATE TABLE MajorBank (
     region text,
     bik text
 );
+
+-- jobs099
+-- The creditors of the claims registry, as the registry SQL joins them (Creditor C ON C.contact_id =
+-- CR.contact_id; C.name, C.shortname, C.inn, C.ogrn): the contacts, named as the contact book names them.
+CREATE VIEW Creditor AS
+    SELECT contact_id, concat_ws(' ', lastname, firstname, middlename)::varchar(255) AS name, shortname, inn, ogrn FROM Contact;
+-- The financial analysis conclusions of a procedure, one JSON text (032's FA Storage).
+ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS finanaliz_results text;
