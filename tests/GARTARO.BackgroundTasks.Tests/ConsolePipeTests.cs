@@ -115,6 +115,16 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
         return manproc;
     }
 
+    /// <summary>The file store (FMPATH of settings.config) the console keeps the reports in.</summary>
+    string FileStore()
+    {
+        var store = Path.Combine(Path.GetTempPath(), _db.Name + "_fm");
+        var settings = Path.Combine(Environment.GetEnvironmentVariable("APPDATA"), "EvvoTo", "AMA", "settings.config");
+        if (!Directory.Exists(store))
+            File.WriteAllText(settings, File.ReadAllText(settings).Replace("</Settings>", "<FMPATH>" + store + "</FMPATH></Settings>"));
+        return Directory.CreateDirectory(store).FullName;
+    }
+
     [Fact]
     public async Task Generation_job_ends_in_error_when_no_procedure_of_the_task_is_in_the_database()
     {
@@ -133,10 +143,7 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
         Directory.CreateDirectory(scripts);
         File.WriteAllText(Path.Combine(scripts, "managerReportAU.js"), "define([], function() { return { GetReportAuTemplateData: function(data) {" +
             " return '<html><head><style></style></head><body><p>' + data.reportModel.Должник.Наименование + '</p></body></html>'; } }; });");
-        // The file store the report is saved in (FMPATH of settings.config).
-        var store = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), _db.Name + "_fm")).FullName;
-        var settings = Path.Combine(Environment.GetEnvironmentVariable("APPDATA"), "EvvoTo", "AMA", "settings.config");
-        File.WriteAllText(settings, File.ReadAllText(settings).Replace("</Settings>", "<FMPATH>" + store + "</FMPATH></Settings>"));
+        var store = FileStore();
         var author = Guid.NewGuid();
         var manproc = PersonalProcedure();
         var task = Queue(author, TaskOperationType.GenerationReportAU, manproc);
@@ -161,5 +168,31 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
         // Ready, Approved and Sent each leave their date on the way.
         Assert.Equal(1L, _db.Scalar("SELECT count(*) FROM Report WHERE manproc_id = @p AND status = '4' AND ready_date IS NOT NULL" +
             " AND approve_date IS NOT NULL AND sent_date IS NOT NULL AND creditor_sent_date IS NULL", ("p", manproc)));
+    }
+
+    [Fact]
+    public async Task Creditor_email_job_converts_the_report_to_PDF_for_the_registrys_creditors_and_leaves_it_Sent_when_the_mail_module_is_missing()
+    {
+        var author = Guid.NewGuid();
+        var manproc = PersonalProcedure();
+        var quarter = QuarterHelper.GetQuarterByDate(DateTime.Now);
+        _db.Insert("Report", ("manproc_id", manproc), ("period_start_date", quarter.StartDate), ("period_end_date", quarter.EndDate),
+            ("status", "4"), ("stored_date", quarter.StartDate), ("file_name", "2024_1кв_Иванов_ИИ_РИ"), ("attachments", "[]"));
+        var reports = Directory.CreateDirectory(Path.Combine(FileStore(), "Документы Сидоров ПИ", "Иванов Иван Иванович, РИ", "Отчеты")).FullName;
+        File.WriteAllText(Path.Combine(reports, "2024_1кв_Иванов_ИИ_РИ.doc"), "<html><body><p>Отчёт</p></body></html>");
+        Guid creditor = Guid.NewGuid(), registry = Guid.NewGuid(), claim = Guid.NewGuid();
+        _db.Insert("Contact", ("contact_id", creditor), ("type_id", new Guid("00000003-0000-0000-0000-000000000000")),
+            ("lastname", "ООО Кредит"), ("shortname", "ООО Кредит"), ("inn", "7701000001"), ("email", "creditor@example.test"));
+        _db.Insert("CreditorRegistry", ("registry_id", registry), ("root_id", registry), ("manproc_id", manproc), ("contact_id", creditor), ("queue", (short)3));
+        _db.Insert("CreditorClaim", ("claim_id", claim), ("root_id", claim), ("registry_id", registry), ("include", true));
+        var task = Queue(author, TaskOperationType.SendingReportToCreditorsViaEmail, manproc, ReportStatus.CreditorSent);
+
+        Assert.Equal(new[] { TaskCurrentStatusType.Executing, TaskCurrentStatusType.Error }, await RunConsole(author, task.Id));
+        // The report was copied, converted and the letter made up; the rsem mail module (the vendor's
+        // sending service) is not here, so the send fails and the temporary copy is removed.
+        var details = BackgroundTasksDAO.GetById(task.Id).TaskDetailsLogJson;
+        Assert.Contains("\"Отправка отчёта кредиторам\"", details);
+        Assert.Equal("4", _db.Scalar("SELECT status FROM Report WHERE manproc_id = @p", ("p", manproc)));
+        Assert.False(File.Exists(Path.Combine(Path.GetDirectoryName(reports), "_temp.doc")));
     }
 }
