@@ -1918,6 +1918,23 @@ CREATE TABLE MajorBank (
     bik text
 );
 
+-- a032
+-- A debtor's supervisory-authority contact, one per contact type (032 RegulationContactsBO through
+-- RegulationContactRepository): the authority's name, address, region, its id at the contact service and INN,
+-- and whether the manager allows sending it on.
+CREATE TABLE RegulationContact (
+    regulation_contact_id uuid PRIMARY KEY,
+    contact_id uuid,
+    debtor_id uuid,
+    contact_type text,
+    short_name text,
+    address text,
+    region_code integer,
+    uid text,
+    send_allowed boolean,
+    inn text
+);
+
 -- jobs099
 -- The creditors of the claims registry, as the registry SQL joins them (Creditor C ON C.contact_id =
 -- CR.contact_id; C.name, C.shortname, C.inn, C.ogrn): the contacts, named as the contact book names them.
