@@ -146,9 +146,14 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
         var store = FileStore();
         var author = Guid.NewGuid();
         var manproc = PersonalProcedure();
+        // The quarter's row the Word report scheduler (026) puts in the background before it queues the task.
+        var quarter = QuarterHelper.GetQuarterByDate(DateTime.Now);
+        _db.Insert("Report", ("manproc_id", manproc), ("period_start_date", quarter.StartDate), ("period_end_date", quarter.EndDate),
+            ("status", ((int)ReportStatus.BackgroundProcessing).ToString()));
         var task = Queue(author, TaskOperationType.GenerationReportAU, manproc);
 
         Assert.Equal(new[] { TaskCurrentStatusType.Executing, TaskCurrentStatusType.Completed }, await RunConsole(author, task.Id));
+        Assert.Equal(1L, _db.Scalar("SELECT count(*) FROM Report WHERE manproc_id = @p", ("p", manproc)));
         var fileName = (string)_db.Scalar("SELECT file_name FROM Report WHERE manproc_id = @p AND status = '1'", ("p", manproc));
         Assert.EndsWith("кв_Иванов_ИИ_РИ", fileName);
         Assert.Single(Directory.GetFiles(store, fileName + ".doc", SearchOption.AllDirectories));
