@@ -184,6 +184,17 @@ Namespace BackgroundTasks
             Return result
         End Function
 
+        ''' <summary>
+        ''' The page's own markup, as LoadPacketRequestForm gives it for the packet request page.
+        ''' </summary>
+        Public Function LoadPacketRequestBankForm() As String Implements IExternalPacketRequestBank.LoadPacketRequestBankForm
+            Return File.ReadAllText(PathHelper.DebtorBankPacketRequest)
+        End Function
+
+        Public Function GetDataFromLookup(organizationType As String) As String Implements IExternalPacketRequestBank.GetDataFromLookup
+            Return Global.ManagerProcedureForms.PacketRequestForm.SelectOrganization(organizationType)
+        End Function
+
         Public Function GetMaskMailOut() As String Implements IExternalPacketRequestBank.GetMaskMailOut
             Dim maskMailOut As String = ""
             Try

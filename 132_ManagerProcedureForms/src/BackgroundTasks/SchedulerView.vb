@@ -329,7 +329,7 @@ Namespace BackgroundTasks
             ' The Finally unhooks the sync events whether DoSync returns or throws, so this
             ' instance stops calling back into the view.
             Try
-                Dim addedEventIds As String = Me.m_GoogleCalendarSync.DoSync()
+                Dim addedEventIds As String = Me.m_GoogleCalendarSync.DoSync(False)
                 ' Message carries the string returned by DoSync. It is handed to the page
                 ' unchanged.
                 e.Result = New SyncState(operationId, addedEventIds)

@@ -68,12 +68,61 @@ Namespace ManagerProcedureForms
             ' termination wording.
             If messageEfrsbModel.MessageDate.HasValue Then
                 If Not messageEfrsbModel.MessageDate.Value = Date.MinValue AndAlso Not String.IsNullOrWhiteSpace(messageEfrsbModel.MessageNumber) Then
-                    efrsbMessageText = $"Сообщение на ЕФРСБ о {If(processFinishStatus = Domain.ManagerProcedure.ProcedureFinishStatus.Finished, "завершении процедуры", "прекращении производства")} № {messageEfrsbModel.MessageNumber} от {messageEfrsbModel.MessageDate.Value:dd.MM.yyyy}"
+                    efrsbMessageText = $"Сообщение на ЕФРСБ о {If(processFinishStatus = Domain.ManagerProcedure.ProcedureFinishStatus.Completed, "завершении процедуры", "прекращении производства")} № {messageEfrsbModel.MessageNumber} от {messageEfrsbModel.MessageDate.Value:dd.MM.yyyy}"
                 End If
             End If
 
             Return efrsbMessageText
         End Function
+
+        ''' <summary>
+        ''' The text of the message stored for the procedure's decree of this status.
+        ''' </summary>
+        Public Function GetEfrsbText(manProcId As Guid, status As Domain.ManagerProcedure.ProcedureFinishStatus, isRd As Boolean) As String Implements IProcedureStatusBridge.GetEfrsbText
+            Dim finishModel As New Domain.ManagerProcedure.ManagerProcedureFinishModel With {.ManProcId = manProcId, .ProcedureFinishStatus = status}
+            messageEfrsbModel = GetFillingMessageEfrsbModel(finishModel, GetArbitralDecreeType(status, isRd), MessageType.ArbitralDecree)
+            Return GetEfrsbMessageText(status)
+        End Function
+
+        ''' <summary>
+        ''' The stored demand of the decree for the procedure, or a new one dated today; a stored
+        ''' demand's item id becomes the link.
+        ''' </summary>
+        Private Function GetFillingMessageEfrsbModel(processFinishModel As Domain.ManagerProcedure.ManagerProcedureFinishModel, decreeType As ArbitralDecreeType, efrsbMessageType As MessageType) As DataAboutMessageEfrsbModel
+            Dim manProcRow = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(processFinishModel.ManProcId).ManagerProcedure(0)
+            Dim demands = _efrsbDemandDao.DoSelectCommandByManProcIdAndArbitraDecreeType(processFinishModel.ManProcId, CShort(decreeType))
+            If demands.EfrsbDemand.Count = 0 Then
+                Return DataAboutMessageEfrsbController.GetNewDataEfrsb(manProcRow, decreeType, efrsbMessageType, Date.Today)
+            End If
+            If Not demands.EfrsbDemand(0).Isitem_idNull Then
+                _linkedItemId = demands.EfrsbDemand(0).item_id
+            End If
+            Return DataAboutMessageEfrsbController.GetDataEfrsbByRowWithManProcRow(demands.EfrsbDemand(0), manProcRow)
+        End Function
+
+        ''' <summary>
+        ''' Saves the message kept by OpenEfrsbMessageDataForm as the procedure's demand of its
+        ''' decree, linked by the kept id. Nothing is saved while no message is kept.
+        ''' </summary>
+        Public Sub CreateOrUpdateEfrsbDemand(model As Domain.ManagerProcedure.ManagerProcedureFinishModel, isRd As Boolean) Implements IProcedureStatusBridge.CreateOrUpdateEfrsbDemand
+            If messageEfrsbModel Is Nothing Then
+                Return
+            End If
+            Dim demands = _efrsbDemandDao.DoSelectCommandByManProcIdAndArbitraDecreeType(model.ManProcId, CShort(messageEfrsbModel.ArbitralDecreeType))
+            If demands.EfrsbDemand.Count = 0 Then
+                Dim newRow = demands.EfrsbDemand.NewEfrsbDemandRow()
+                newRow.id = Guid.NewGuid()
+                demands.EfrsbDemand.AddEfrsbDemandRow(newRow)
+            End If
+            Dim row = demands.EfrsbDemand(0)
+            messageEfrsbModel.ItemId = _linkedItemId
+            DataAboutMessageEfrsbController.SetDataInRowFromDataEfrsbModel(row, messageEfrsbModel)
+            If row.RowState = DataRowState.Added Then
+                _efrsbDemandDao.DoInsertCommand(demands)
+            Else
+                _efrsbDemandDao.DoUpdateCommand(demands)
+            End If
+        End Sub
 
         Public Sub DeleteLinkedEfrsbDemand(procedureId As Guid) Implements IProcedureStatusBridge.DeleteLinkedEfrsbDemand
             Me._efrsbDemandDao.DoDeleteAllCompleteProcedureMessagesByManProcId(procedureId, Nothing)
@@ -86,17 +135,17 @@ Namespace ManagerProcedureForms
         End Sub
 
         ''' <summary>
-        ''' Finished with confirmation gives CompletionProcedure, Finished without it gives Other,
-        ''' Terminated gives Termination, and any other status keeps ArbitralDecree.
+        ''' Completed gives the completion of the debt restructuring (isRd) or of the sale of the
+        ''' estate, ProductionFinished the end of the proceedings, and any other status no decree.
         ''' </summary>
         Private Function GetArbitralDecreeType(processFinishStatus As Domain.ManagerProcedure.ProcedureFinishStatus, requestConfirmation As Boolean) As ArbitralDecreeType
-            Dim decreeType As ArbitralDecreeType = ArbitralDecreeType.ArbitralDecree
+            Dim decreeType As ArbitralDecreeType = ArbitralDecreeType.ArbitralDecreeEmpty
 
             Select Case processFinishStatus
-                Case Domain.ManagerProcedure.ProcedureFinishStatus.Finished
-                    decreeType = If(requestConfirmation, ArbitralDecreeType.ArbitralDecreeCompletionProcedure, ArbitralDecreeType.Other)
-                Case Domain.ManagerProcedure.ProcedureFinishStatus.Terminated
-                    decreeType = ArbitralDecreeType.ArbitralDecreeTermination
+                Case Domain.ManagerProcedure.ProcedureFinishStatus.Completed
+                    decreeType = If(requestConfirmation, ArbitralDecreeType.ArbitralDecree21, ArbitralDecreeType.ArbitralDecree25)
+                Case Domain.ManagerProcedure.ProcedureFinishStatus.ProductionFinished
+                    decreeType = ArbitralDecreeType.ArbitralDecree8
             End Select
 
             Return decreeType

@@ -918,6 +918,13 @@ Partial Public Class PacketRequestForm
     End Sub
 
     Public Function GetDataFromLookup(sonDoc As String) As String Implements IExternalPacketRequest.GetDataFromLookup
+        Return SelectOrganization(sonDoc)
+    End Function
+
+    ''' <summary>
+    ''' The organization lookup, shared with the bank request pages (PacketRequestBankForm, RequestBankForm).
+    ''' </summary>
+    Friend Shared Function SelectOrganization(sonDoc As String) As String
         Dim str As String
         Try
             Dim lookupSettings As LookupSettings
@@ -1531,11 +1538,11 @@ Partial Public Class PacketRequestForm
         Return result
     End Function
 
-    Private Function ProcessContactData(rows As IEnumerable(Of ContactDS.ContactRow)) As String
-        Return JSerializer.Serialize(SetupContactData(rows.ElementAtOrDefault(0)))
+    Private Shared Function ProcessContactData(rows As IEnumerable(Of ContactDS.ContactRow)) As String
+        Return New JavaScriptSerializer().Serialize(SetupContactData(rows.ElementAtOrDefault(0)))
     End Function
 
-    Private Function SetupContactData(lookupRow As ContactDS.ContactRow) As Object
+    Private Shared Function SetupContactData(lookupRow As ContactDS.ContactRow) As Object
         ' The job variable holds the post_index column.
         Dim job As String = GetCheckedValue(lookupRow, "post_index")
         Dim region As String = GetCheckedValue(lookupRow, "region1")
@@ -1603,6 +1610,13 @@ Partial Public Class PacketRequestForm
 
     Public Function GetRegulationContactsByType(sonDoc As String) As String Implements IRegulationContactExternal.GetRegulationContactsByType
         Return _bo.GetContactListByDebtorByType(_deptorId, sonDoc)
+    End Function
+
+    ''' <summary>
+    ''' The bodies of the region are those listed for this form's debtor.
+    ''' </summary>
+    Public Function GetRegulationContactsByRegion(regionCode As Integer) As String Implements IRegulationContactExternal.GetRegulationContactsByRegion
+        Return _bo.GetContactListByDebtor(_deptorId)
     End Function
 
     Public Function GetSearchOptions() As String

@@ -680,6 +680,14 @@ Namespace CreditorClaims
             SendStatistic(DMStatisticSections.AddScanPassport)
         End Sub
 
+        Public Sub SendStatisticsAddINN() Implements IDebtorDocScanBridge.SendStatisticsAddINN
+            SendStatistic(DMStatisticSections.DMS_ADD_INN)
+        End Sub
+
+        Public Sub SendStatisticsAddSNILS() Implements IDebtorDocScanBridge.SendStatisticsAddSNILS
+            SendStatistic(DMStatisticSections.DMS_ADD_SNILS)
+        End Sub
+
         ''' <summary>
         ''' Отправляет статистику в Datamart
         ''' </summary>

@@ -815,6 +815,25 @@ Partial Public Class DebtorForm
 
 #End Region
 
+#Region "Удаление супруга, иждивенца, подопечного"
+
+    ''' <summary>
+    ''' The page removes the row itself once the user confirms; No keeps it.
+    ''' </summary>
+    Public Function DeleteSpouse(spouseId As String) As Boolean Implements IExternalDebtor.DeleteSpouse
+        Return OBVEVO.Common.Alert.YesNo(Me, "Удалить сведения о супруге?")
+    End Function
+
+    Public Function DeleteDependent(dependentId As String) As Boolean Implements IExternalDebtor.DeleteDependent
+        Return OBVEVO.Common.Alert.YesNo(Me, "Удалить сведения об иждивенце?")
+    End Function
+
+    Public Function DeleteHeir(heirId As String) As Boolean Implements IExternalDebtor.DeleteHeir
+        Return OBVEVO.Common.Alert.YesNo(Me, "Удалить сведения о подопечном?")
+    End Function
+
+#End Region
+
 #Region "Открыть форму ввода подопечного"
 
     ''' <summary>

@@ -215,7 +215,7 @@ Public Class LivingWageDocumentService
 
 #End Region
 
-	Public Function GetLivingWagesByRegionDic() As IDictionary(Of String, SubLevelBase)
+	Public Function GetLivingWagesByRegionDic() As IDictionary(Of String, SubLevelBase) Implements IMassiveRepaymentBridge.GetLivingWagesByRegionDic
 
 		Dim licenseEndDate = LicenseDB.GetLicenseEndDate()
 		' The licence counts as valid while either the tech-support end date or the licence end

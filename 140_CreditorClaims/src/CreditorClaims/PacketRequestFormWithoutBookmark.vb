@@ -2019,6 +2019,20 @@ Partial Public Class PacketRequestForm
         Return _regulationContactsBO.GetContactListByDebtorByType(_deptor_id, contactType)
     End Function
 
+    ''' <summary>
+    ''' The bodies of the region are those listed for this form's debtor.
+    ''' </summary>
+    Public Function GetRegulationContactsByRegion(regionCode As Integer) As String Implements IRegulationContactExternal.GetRegulationContactsByRegion
+        Return _regulationContactsBO.GetContactListByDebtor(_deptor_id)
+    End Function
+
+    ''' <summary>
+    ''' The same licence condition as in ManagerProcedureForms.PacketRequestForm.
+    ''' </summary>
+    Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPacketRequest.IsEnableToEditDebtorInn
+        Return Not (OBVEVO.Common.Common.g_IsPro AndAlso LicenseInfo2.State.NeedCheck > 0)
+    End Function
+
     Public Function GetKO(queryText As String) As String Implements IExternalPacketRequest.GetKO
         Return _regulationContactsBO.GetRegulationContactFromMimelio(queryText)
     End Function

@@ -403,6 +403,12 @@ Namespace CreditorClaims
             Return formId.ToString
         End Function
 
+        Public Function OpenProcedureStatusForm() As String Implements IManagerProcedurePropsMainTabExternal(Of ManProcGeneralTab).OpenProcedureStatusForm
+            Dim formId As Guid = Guid.NewGuid
+            Parent.OpenModalBackgroundForm(New BwFormArgs(formId, "OpenProcedureStatusForm", String.Empty, String.Empty))
+            Return formId.ToString
+        End Function
+
         Public Sub ShowWarningError(message As String) Implements IManagerProcedurePropsMainTabExternal(Of ManProcGeneralTab).ShowWarningError
             ' If Parent is not a Form, TryCast gives Nothing and the warning is shown without an
             ' owner.

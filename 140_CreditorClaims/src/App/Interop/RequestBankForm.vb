@@ -140,6 +140,19 @@ Public Class RequestBankForm
         Return Newtonsoft.Json.JsonConvert.SerializeObject(BankRequestContent)
     End Function
 
+    ''' <summary>
+    ''' The page's own markup, as LoadPacketRequestForm gives it for the packet request page.
+    ''' </summary>
+    Public Function LoadPacketRequestBankForm() As String _
+        Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.LoadPacketRequestBankForm
+        Return System.IO.File.ReadAllText(OBVEVO.WebForms.Helpers.PathHelper.DebtorBankPacketRequest)
+    End Function
+
+    Public Function GetDataFromLookup(organizationType As String) As String _
+        Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.GetDataFromLookup
+        Return Global.ManagerProcedureForms.PacketRequestForm.SelectOrganization(organizationType)
+    End Function
+
     Public Function GetMaskMailOut() As String _
         Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.GetMaskMailOut
         Dim MaskMailOut As String

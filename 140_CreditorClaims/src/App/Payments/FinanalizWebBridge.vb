@@ -67,7 +67,7 @@ Public Class FinanalizWebBridge
     Return String.Empty
   End Function
 
-  Public Overrides Sub SaveToAMA(Sum As String)
+  Public Overrides Sub SaveToAMA(Sum As String) Implements IExternalWebFinanaliz.SaveJsonToDataBaseExternal
 
   End Sub
 
