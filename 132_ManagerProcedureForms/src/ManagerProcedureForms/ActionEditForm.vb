@@ -23,25 +23,25 @@ Partial Public Class ActionEditForm
     Private _components As System.ComponentModel.IContainer
 
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
-    Friend WithEvents _propsTabs As System.Windows.Forms.TabControl
-    Friend WithEvents _okButton As StandardImageButton
-    Friend WithEvents _titleLabel As System.Windows.Forms.Label
-    Friend WithEvents _nameLabel As System.Windows.Forms.Label
-    Friend WithEvents _nameBox As System.Windows.Forms.TextBox
-    Friend WithEvents _descriptionLabel As System.Windows.Forms.Label
-    Friend WithEvents _descriptionBox As System.Windows.Forms.TextBox
-    Friend WithEvents _deadlineLabel As System.Windows.Forms.Label
-    Friend WithEvents _deadlineBox As System.Windows.Forms.TextBox
-    Friend WithEvents _deadlineHintLabel As System.Windows.Forms.Label
-    Friend WithEvents _doneCheck As System.Windows.Forms.CheckBox
-    Friend WithEvents _archiveTab As System.Windows.Forms.TabPage
-    Friend WithEvents _archivePanel As System.Windows.Forms.Panel
-    Friend WithEvents _sortMenu As System.Windows.Forms.ContextMenu
-    Friend WithEvents _toolBar As System.Windows.Forms.ToolBar
-    Friend WithEvents _sortButton As System.Windows.Forms.ToolBarButton
-    Friend WithEvents _refreshButton As System.Windows.Forms.ToolBarButton
-    Friend WithEvents _sectionPanel7 As System.Windows.Forms.Panel
-    Friend WithEvents _sectionPanel8 As System.Windows.Forms.Panel
+    Friend WithEvents tabProps As System.Windows.Forms.TabControl
+    Friend WithEvents btnOk As StandardImageButton
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents txtName As System.Windows.Forms.TextBox
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents txtDescription As System.Windows.Forms.TextBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents txtDeadline As System.Windows.Forms.TextBox
+    Friend WithEvents lblDeadlineDescription As System.Windows.Forms.Label
+    Friend WithEvents chkDone As System.Windows.Forms.CheckBox
+    Friend WithEvents tabArchive As System.Windows.Forms.TabPage
+    Friend WithEvents Panel3 As System.Windows.Forms.Panel
+    Friend WithEvents mnuSortPopup As System.Windows.Forms.ContextMenu
+    Friend WithEvents ctlToolBar As System.Windows.Forms.ToolBar
+    Friend WithEvents btnSort As System.Windows.Forms.ToolBarButton
+    Friend WithEvents btnRefresh As System.Windows.Forms.ToolBarButton
+    Friend WithEvents Panel7 As System.Windows.Forms.Panel
+    Friend WithEvents Panel8 As System.Windows.Forms.Panel
     Friend WithEvents _docHeaderPanel As System.Windows.Forms.Panel
     Friend WithEvents _docFooterPanel As System.Windows.Forms.Panel
     Friend WithEvents _docToolbarPanel As System.Windows.Forms.Panel
@@ -178,7 +178,7 @@ Partial Public Class ActionEditForm
 
     Public Sub New()
         InitializeComponent()
-        ' This must run after InitializeComponent, because it uses _paramGrid and its header rows,
+        ' This must run after InitializeComponent, because it uses ctlParamGrid and its header rows,
         ' which exist only once the designer code has built them.
         ConfigureParamGrid()
         Dim images As New ImageList()
@@ -195,8 +195,8 @@ Partial Public Class ActionEditForm
         ' Any image list assigned earlier is detached before the new one is attached. Toolbar
         ' buttons pick images by ImageIndex, so the order of the Add calls above decides which
         ' icon each button shows.
-        _toolBar.ImageList = Nothing
-        _toolBar.ImageList = images
+        ctlToolBar.ImageList = Nothing
+        ctlToolBar.ImageList = images
         ' The handle-backed Graphics gives the screen DPI that the form's own layout uses. The
         ' Using block releases the GDI object right away, because it is needed only once.
         Using g As Graphics = Me.CreateGraphics()
@@ -211,21 +211,21 @@ Partial Public Class ActionEditForm
     Private Sub ConfigureParamGrid()
         ' The handler is attached before any data reaches the grid, so every parameter row passes
         ' through OnAddingParamRow as it is added.
-        AddHandler _paramGrid.Grid.AddingDataRow, AddressOf OnAddingParamRow
-        _paramGrid.Grid.Font = New Font("Segoe UI", 10.25F, FontStyle.Regular, GraphicsUnit.Point, CByte(204))
-        _paramGrid.Grid.AllowCellNavigation = False
+        AddHandler ctlParamGrid.Grid.AddingDataRow, AddressOf OnAddingParamRow
+        ctlParamGrid.Grid.Font = New Font("Segoe UI", 10.25F, FontStyle.Regular, GraphicsUnit.Point, CByte(204))
+        ctlParamGrid.Grid.AllowCellNavigation = False
         ' The grid is for display only. With cell navigation also off, no cell can receive an
         ' editor.
-        _paramGrid.Grid.[ReadOnly] = True
+        ctlParamGrid.Grid.[ReadOnly] = True
         ' Hiding the pane and also setting its width to zero keeps a blank gutter from appearing
         ' on the left of the rows.
-        _paramGrid.Grid.RowSelectorPane.Visible = False
-        _paramGrid.Grid.RowSelectorPane.Width = 0
-        _paramGrid.Grid.ShowTreeLines = False
-        _paramGrid.Grid.BorderStyle = BorderStyle.None
+        ctlParamGrid.Grid.RowSelectorPane.Visible = False
+        ctlParamGrid.Grid.RowSelectorPane.Width = 0
+        ctlParamGrid.Grid.ShowTreeLines = False
+        ctlParamGrid.Grid.BorderStyle = BorderStyle.None
         ' This assumes the first fixed header row is a MyColumnManagerRow. Any other row type
         ' makes the cast throw, and a grid with no fixed header rows makes the index fail.
-        Dim headerRow As MyColumnManagerRow = CType(_paramGrid.Grid.FixedHeaderRows(0), MyColumnManagerRow)
+        Dim headerRow As MyColumnManagerRow = CType(ctlParamGrid.Grid.FixedHeaderRows(0), MyColumnManagerRow)
         ' Sorting is turned off so the parameters stay in the order they were supplied.
         headerRow.AllowSort = False
         headerRow.Height = 30

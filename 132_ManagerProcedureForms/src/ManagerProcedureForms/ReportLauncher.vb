@@ -115,9 +115,7 @@ Public Class ReportLauncher
             ShowClaimHistoryWarning(procedureId, owner)
             ' The report's notion of "now" comes from the ManagerReportDateTime setting, not from
             ' the system clock.
-            Dim bridge = New ReportPreviewBridge(New AMATimeProvider(OBVEVO.Common.Settings.Instance.ManagerReportDateTime))
-            Dim reportDao As New MassReportDAO(OBVEVO.Data.DB.g_Connection)
-            Dim reportController As New MassReportController(reportDao, OBVEVO.Common.Common.g_IsProPlus, WorkspaceState.CurrentUser.Id, WorkspaceState.CurrentManagerId, bridge)
+            Dim reportController As MassReportController = CreateMassReportController()
             Using dialog As New ManagerReportPreviewForm(procedureId, WorkspaceState.CurrentUser.Id, reportController, creditorClaim)
                 If dialog.ShowDialog(owner) = DialogResult.OK AndAlso String.IsNullOrEmpty(dialog._requestedSection) = False Then
                     OpenSection(dialog._requestedSection)
@@ -129,6 +127,14 @@ Public Class ReportLauncher
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' The reports controller of both previews (ManagerReportPreviewForm2 asks for it on its first report call).
+    ''' </summary>
+    Friend Shared Function CreateMassReportController() As MassReportController
+        Dim bridge = New ReportPreviewBridge(New AMATimeProvider(OBVEVO.Common.Settings.Instance.ManagerReportDateTime))
+        Dim reportDao As New MassReportDAO(OBVEVO.Data.DB.g_Connection)
+        Return New MassReportController(reportDao, OBVEVO.Common.Common.g_IsProPlus, WorkspaceState.CurrentUser.Id, WorkspaceState.CurrentManagerId, bridge)
+    End Function
 
 End Class
 End Namespace

@@ -5,20 +5,20 @@ Partial Public Class AccountTransactionForm
     'Required by the Windows Form Designer
     Private _components As System.ComponentModel.IContainer
 
-    Friend WithEvents propsTabs As System.Windows.Forms.TabControl
-    Friend WithEvents cancelButton As System.Windows.Forms.Button
-    Friend WithEvents okButton As System.Windows.Forms.Button
-    Friend WithEvents validationTips As System.Windows.Forms.ToolTip
-    Friend WithEvents accountTargetLabel As System.Windows.Forms.Label
-    Friend WithEvents generalPropsPage As System.Windows.Forms.TabPage
-    Friend WithEvents buttonImages As System.Windows.Forms.ImageList
-    Friend WithEvents amountLabel As System.Windows.Forms.Label
-    Friend WithEvents accountSourceLabel As System.Windows.Forms.Label
-    Friend WithEvents accountTargetTextLabel As System.Windows.Forms.Label
-    Friend WithEvents transactionDateLabel As System.Windows.Forms.Label
-    Friend WithEvents amountBox As System.Windows.Forms.TextBox
-    Friend WithEvents accountTargetCombo As System.Windows.Forms.ComboBox
-    Friend WithEvents accountSourceCombo As System.Windows.Forms.ComboBox
+    Friend WithEvents tcProps As System.Windows.Forms.TabControl
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Friend WithEvents btnOk As System.Windows.Forms.Button
+    Friend WithEvents ttValidation As System.Windows.Forms.ToolTip
+    Friend WithEvents lblAccountTarget As System.Windows.Forms.Label
+    Friend WithEvents tabPropsGeneral As System.Windows.Forms.TabPage
+    Friend WithEvents imglButton As System.Windows.Forms.ImageList
+    Friend WithEvents lblAmount As System.Windows.Forms.Label
+    Friend WithEvents lblAccountSource As System.Windows.Forms.Label
+    Friend WithEvents lblAccountTargetText As System.Windows.Forms.Label
+    Friend WithEvents lblTransactionDate As System.Windows.Forms.Label
+    Friend WithEvents tbAmount As System.Windows.Forms.TextBox
+    Friend WithEvents cmbAccountTarget As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbAccountSource As System.Windows.Forms.ComboBox
     Friend WithEvents notesBox As System.Windows.Forms.TextBox
     Friend WithEvents subcategoryLabel As System.Windows.Forms.Label
     Friend WithEvents categoryLabel As System.Windows.Forms.Label
@@ -259,23 +259,23 @@ Partial Public Class AccountTransactionForm
 
     Public Sub New()
         InitializeComponent()
-        ' Attached here rather than before InitializeComponent, because categoryCombo is only
+        ' Attached here rather than before InitializeComponent, because cmbCategory is only
         ' created there and adding a handler to Nothing would throw. Every handler added here is
         ' removed again in Dispose, so keep the two lists in step.
-        AddHandler categoryCombo.TextChanged, AddressOf OnTransferTypeChanged
-        AddHandler categoryCombo.CreateItemClicked, AddressOf AddNewCategory
+        AddHandler cmbCategory.TextChanged, AddressOf OnTransferTypeChanged
+        AddHandler cmbCategory.CreateItemClicked, AddressOf AddNewCategory
     End Sub
 
     'Form overrides dispose to clean up the component list.
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             ' This check lets Dispose run without error even if InitializeComponent failed before
-            ' categoryCombo was created.
-            If Not categoryCombo Is Nothing Then
+            ' cmbCategory was created.
+            If Not cmbCategory Is Nothing Then
                 ' The combo's event lists hold delegates that reference this form. Detaching them
                 ' means the combo no longer points back at the disposed form.
-                RemoveHandler categoryCombo.TextChanged, AddressOf OnTransferTypeChanged
-                RemoveHandler categoryCombo.CreateItemClicked, AddressOf AddNewCategory
+                RemoveHandler cmbCategory.TextChanged, AddressOf OnTransferTypeChanged
+                RemoveHandler cmbCategory.CreateItemClicked, AddressOf AddNewCategory
             End If
             If Not (_components Is Nothing) Then
                 _components.Dispose()

@@ -20,17 +20,17 @@ Partial Public Class ContactEditForm
     Private _components As System.ComponentModel.IContainer
 
 #Region " Controls "
-    Friend WithEvents _propsTabControl As System.Windows.Forms.TabControl
-    Friend WithEvents _mainPanel As System.Windows.Forms.Panel
-    Friend WithEvents _cancelButton As System.Windows.Forms.Button
-    Friend WithEvents _okButton As System.Windows.Forms.Button
-    Friend WithEvents _validationTip As System.Windows.Forms.ToolTip
-    Friend WithEvents _contactTypeComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents _typeLabel As System.Windows.Forms.Label
-    Friend WithEvents _middleNameTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _middleNameLabel As System.Windows.Forms.Label
-    Friend WithEvents _firstNameTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _firstNameLabel As System.Windows.Forms.Label
+    Friend WithEvents tabProps As System.Windows.Forms.TabControl
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Friend WithEvents btnOk As System.Windows.Forms.Button
+    Friend WithEvents tipValidation As System.Windows.Forms.ToolTip
+    Friend WithEvents cmbTypes As System.Windows.Forms.ComboBox
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents tbMiddleName As System.Windows.Forms.TextBox
+    Friend WithEvents lblMName As System.Windows.Forms.Label
+    Friend WithEvents tbFirstName As System.Windows.Forms.TextBox
+    Friend WithEvents lblFName As System.Windows.Forms.Label
     Friend WithEvents _lastNameBox As System.Windows.Forms.TextBox
     Friend WithEvents _lastNameLabel As System.Windows.Forms.Label
     Friend WithEvents _shortNameBox As System.Windows.Forms.TextBox

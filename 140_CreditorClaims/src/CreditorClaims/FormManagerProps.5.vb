@@ -91,9 +91,9 @@ Partial Public Class FormManagerProps
         ' Both radio handlers call this. Switching roles raises CheckedChanged on both buttons, so
         ' the label is set twice with the same result.
         If rbCustomer.Checked Then
-            Me.lblDordadorLogin.Text = "Логин:"
+            Me.lblRsitLogin.Text = "Логин:"
         Else
-            Me.lblDordadorLogin.Text = "Email:"
+            Me.lblRsitLogin.Text = "Email:"
         End If
     End Sub
     Private Sub OnCustomerRoleChanged(sender As Object, e As EventArgs) Handles rbCustomer.CheckedChanged
@@ -105,7 +105,7 @@ Partial Public Class FormManagerProps
     End Sub
 
 
-    Private Sub OpenDordadorAuthLink(sender As Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkDordadorRu.LinkClicked
+    Private Sub OpenDordadorAuthLink(sender As Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkRsitRu.LinkClicked
         Try
             WinAPIWrapper.ShellExecute("https://portal.example/auth/")
         Catch ex As Exception

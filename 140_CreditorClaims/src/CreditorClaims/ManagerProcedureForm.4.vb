@@ -113,7 +113,6 @@ Namespace ManagerProcedureForms
             AddHandler _measureList.OpenMailOutPropsEvent, AddressOf OpenMeasureDialog
             AddHandler _measureList.OpenNewMailInFormEvent, AddressOf AddDefaultMeasure
             AddHandler _measureList.OpenMailInPropsEvent, AddressOf EditMeasureById
-            lnkSendEmail.Text = OBVEVO.Common.Settings.Instance.InfoEmail
             Dim tabHeight, tabWidth As Single
             Dim bridge As SubsidiaryBridge
             Dim row As ManagerProcedureDS.ManagerProcedureRow
@@ -139,20 +138,12 @@ Namespace ManagerProcedureForms
                 lblProjectGroupTitleLabel.Visible = False
                 lblProjectGroupTitle.Visible = False
                 btnChangerProcedureProjectGroup.Visible = False
-                lblAdvert1.Visible = True
-                lblAdvert2.Visible = True
-                lblAdvert3.Visible = True
-                lnkAboutEnterprise.Visible = True
-                lnkSendEmail.Visible = True
+                ucTabWorkGroupAdvert.Visible = True
             Else
                 lblProjectGroupTitleLabel.Visible = True
                 lblProjectGroupTitle.Visible = True
                 btnChangerProcedureProjectGroup.Visible = True
-                lblAdvert1.Visible = False
-                lblAdvert2.Visible = False
-                lblAdvert3.Visible = False
-                lnkAboutEnterprise.Visible = False
-                lnkSendEmail.Visible = False
+                ucTabWorkGroupAdvert.Visible = False
             End If
             Using g As Graphics = Me.CreateGraphics()
                 Dim dpi As Integer = CInt(g.DpiX)
