@@ -274,6 +274,25 @@ Partial Public Class ActionEditForm
     End Function
 
 
+    ''' <summary>
+    ''' Puts the table's rows in the order of the sort expression, in place, because the archive
+    ''' grid reads the table itself; the rows keep their state, or take the table's accepted state.
+    ''' ActionDocumentForm sorts its archive the same way.
+    ''' </summary>
+    Friend Shared Sub SortTable(table As DataTable, sortExpression As String, acceptChanges As Boolean)
+        Dim sortedRows As DataTable = table.Clone()
+        For Each row As DataRow In table.Select(String.Empty, sortExpression, DataViewRowState.CurrentRows Or DataViewRowState.Deleted)
+            sortedRows.ImportRow(row)
+        Next
+        table.Rows.Clear()
+        For Each row As DataRow In sortedRows.Rows
+            table.ImportRow(row)
+        Next
+        If acceptChanges Then
+            table.AcceptChanges()
+        End If
+    End Sub
+
     Private Sub LoadArchive()
         _archiveData = DocumentArchiveBO.GetListByKeys(_procedureId, _actionId)
         ctlArchiveGrid.DataSource = _archiveData.DocumentArchive

@@ -304,7 +304,7 @@ Partial Public Class ActionEditForm
 					Me.CopyArchiveDocument()
 				Case "Sort"
 					' Newest documents first.
-					Me.SortTable(Me._archiveData.DocumentArchive, "[last_updated] DESC", False)
+					SortTable(Me._archiveData.DocumentArchive, "[last_updated] DESC", False)
 				Case "Refresh"
 					Me.LoadArchive()
 				Case Else

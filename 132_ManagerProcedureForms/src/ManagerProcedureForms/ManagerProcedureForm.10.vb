@@ -54,6 +54,21 @@ Partial Public Class ManagerProcedureForm
         End Sub
     End Class
 
+    ''' <summary>
+    ''' The finish status dialog of the procedure, with its EFRSB message kept by the bridge; a debt
+    ''' restructuring (IsSanationMode) is the RD case. Nothing when the dialog is cancelled.
+    ''' </summary>
+    Private Function EditProcedureStatus() As OBVEVO.Domain.ManagerProcedure.ProcedureFinishStatus?
+        Dim bridge As New EfrsbProcedureStatusBridge(New GARTARO.EFRSB.DB.DAO.EfrsbDemandDAO(DB.g_Connection))
+        Dim controller As New GARTARO.ProcedureStatus.Core.ProcedureStatusController(New GARTARO.ProcedureStatus.Data.ProcedureStatusDAO(), bridge)
+        Using statusForm As New GARTARO.ProcedureStatus.Forms.FormProcedureStatus(controller, _manProcId, IsSanationMode)
+            If statusForm.ShowDialog(Me) <> DialogResult.OK Then
+                Return Nothing
+            End If
+            Return statusForm.SelectedStatus
+        End Using
+    End Function
+
     ''' <returns>Действующая дата продления</returns>
     Private Function EditContinueHistory() As Date?
         ' Without a loaded procedure row there is nothing to edit, so the error is shown and no

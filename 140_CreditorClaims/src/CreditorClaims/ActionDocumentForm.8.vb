@@ -240,7 +240,7 @@ Partial Public Class ActionDocumentForm
          Case "RenameDocument" : RenameArchiveDocument()
          Case "CreateMailOut" : MoveArchivesToRegistry()
          Case "CopyDocument" : CopyArchiveDocument()
-         Case "Sort" : LoadDoc(ArchiveData.DocumentArchive, "[last_updated] DESC", False)
+         Case "Sort" : Global.ManagerProcedureForms.ActionEditForm.SortTable(ArchiveData.DocumentArchive, "[last_updated] DESC", False)
          Case "Refresh" : LoadArchive()
          ' Every toolbar button Tag must be one of the cases above. Any other tag throws.
          Case Else : Throw New NotSupportedException("Unknown command")
