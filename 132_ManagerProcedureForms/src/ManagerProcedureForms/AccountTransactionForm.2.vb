@@ -40,6 +40,37 @@ Partial Public Class AccountTransactionForm
         End Get
     End Property
 
+    ''' <summary>
+    ''' The claim's history row written for this transaction (as ValidateLinkedClaimChanges of
+    ''' CreditorClaims.AccountTransactionForm finds it).
+    ''' </summary>
+    Private Function HasLinkedOutcome(row As CreditorRegistryDS.CreditorClaimHistoryRow) As Boolean
+        Return Not row.Isaccount_transaction_idNull AndAlso row.account_transaction_id = GetTransactionIdForLinkedClaim
+    End Function
+
+    Private Function IsLinkedClaim(row As CreditorRegistryDS.CreditorClaimRow) As Boolean
+        Return row.claim_id = TransactionRow.cur_claim_id
+    End Function
+
+    ''' <summary>
+    ''' A debt whose debitor is the payer, matched by name as the 1C bank import matches it.
+    ''' </summary>
+    Private Function MatchesDebitorFilter(row As DeptorsDebtDS.DeptorsDebtRow) As Boolean
+        Return row.DebitorName = tbPayer.Text
+    End Function
+
+    Private Function MatchesSelectedGroup(item As NameIdComboItem) As Boolean
+        Return item.ID = _accountId
+    End Function
+
+    Private Sub MarkSelectedIfInDb(selection As SelectionInfo)
+        selection.IsSelected = selection.InDB
+    End Sub
+
+    Private Sub ClearClaimSelection()
+        cmbCurClaimsQueue.SelectionLength = 0
+    End Sub
+
     Public ReadOnly Property GetSelectionList As List(Of SelectionInfo)
         Get
             Return _selectionList

@@ -31,8 +31,8 @@ Namespace ManagerProcedureForms
                 Return
             End If
 
-            Dim claimRow = GetCreditorRegistryDS.CreditorClaim.Where(AddressOf FilterCache.Instance.IsClaimNotDeleted).FirstOrDefault(AddressOf IsLinkedClaim)
-            Dim historyRow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf FilterCache.Instance.IsClaimHistoryNotDeleted).FirstOrDefault(AddressOf IsLinkedClaimOutcome)
+            Dim claimRow = GetCreditorRegistryDS.CreditorClaim.Where(AddressOf Global.CreditorClaims.AccountTransactionForm.CallbackCache.Instance.IsClaimNotDeleted).FirstOrDefault(AddressOf IsLinkedClaim)
+            Dim historyRow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf Global.CreditorClaims.AccountTransactionForm.CallbackCache.Instance.IsClaimActive).FirstOrDefault(AddressOf HasLinkedOutcome)
             Select Case fillKind
                 Case PropertyKind.All
                     ApplyPaymentDate(claimRow, historyRow)

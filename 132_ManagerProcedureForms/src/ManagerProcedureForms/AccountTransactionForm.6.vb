@@ -216,7 +216,7 @@ Namespace ManagerProcedureForms
             Dim _errorText As New Text.StringBuilder()
             ' First() throws if the registry holds no claim, so at least one claim row must exist.
             Dim _firstCreditorClaimRow As CreditorRegistryDS.CreditorClaimRow = GetCreditorRegistryDS.CreditorClaim.First()
-            Dim _findCreditorClaimHistoryRow As CreditorRegistryDS.CreditorClaimHistoryRow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf FilterCache.Instance.IsClaimHistoryNotDeletedAlt).FirstOrDefault(AddressOf HasLinkedOutcome)
+            Dim _findCreditorClaimHistoryRow As CreditorRegistryDS.CreditorClaimHistoryRow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf Global.CreditorClaims.AccountTransactionForm.CallbackCache.Instance.IsClaimActive).FirstOrDefault(AddressOf HasLinkedOutcome)
             Dim _parsedAmount As Decimal = Decimal.Parse(tbAmount.Text.Trim(), System.Globalization.NumberStyles.Currency)
             Dim _sumPaid As Decimal = ClaimHistoryHelper.SumPaidAmounts(GetCreditorRegistryDS)
             Dim _countLinked As Integer = GetCreditorRegistryDS.CreditorClaimHistory.Count
@@ -318,7 +318,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Private Sub UpdateClaimHistory(ByVal row As AccountDS.AccountTransactionRow, ByVal isRepayment As Boolean, ByVal deleteHistory As Boolean, ByVal createHistory As Boolean)
             If isRepayment Then
-                Dim _creditorClaimHistoryRow As CreditorRegistryDS.CreditorClaimHistoryRow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf FilterCache.Instance.IsClaimHistoryNotDeletedSecond).FirstOrDefault(AddressOf HasLinkedOutcomeAlt)
+                Dim _creditorClaimHistoryRow As CreditorRegistryDS.CreditorClaimHistoryRow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf Global.CreditorClaims.AccountTransactionForm.CallbackCache.Instance.IsClaimActive).FirstOrDefault(AddressOf HasLinkedOutcome)
                 If Not _creditorClaimHistoryRow Is Nothing Then
                     'Корректировка требования
                     'Корректировка даты платежа
@@ -375,7 +375,7 @@ Namespace ManagerProcedureForms
                     'Обновляем статус требования при переводе его в ПОГАШЕНО и не погашено
                     SyncLinkedClaimContact(row.cur_claim_id)
                 Else
-                    Dim _linkedCreditorClaimHistoryRow As CreditorRegistryDS.CreditorClaimHistoryRow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf FilterCache.Instance.IsClaimHistoryNotDeletedThird).FirstOrDefault(AddressOf HasLinkedOutcomeSecond)
+                    Dim _linkedCreditorClaimHistoryRow As CreditorRegistryDS.CreditorClaimHistoryRow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf Global.CreditorClaims.AccountTransactionForm.CallbackCache.Instance.IsClaimActive).FirstOrDefault(AddressOf HasLinkedOutcome)
                     ' Only a modified linked history row is written.
                     If Not _linkedCreditorClaimHistoryRow Is Nothing AndAlso _linkedCreditorClaimHistoryRow.RowState = DataRowState.Modified Then
                         CreditorClaimHistoryBO.Update(GetCreditorRegistryDS, _dbTransaction)

@@ -390,7 +390,7 @@ Partial Public Class AccountTransactionForm
       infoProvider.SetBehavior(ClaimEditDialog.SaveOption.DontSaveInDB)
 
       Dim transactionIdForLinkedClaim As Guid = Me.GetTransactionIdForLinkedClaim
-      Dim rowTransaction = GetCreditorRegistryDS.CreditorClaimHistory.Where(Function(row) row.RowState <> DataRowState.Deleted).FirstOrDefault(AddressOf Me.HasLinkedOutcomeThird)
+      Dim rowTransaction = GetCreditorRegistryDS.CreditorClaimHistory.Where(Function(row) row.RowState <> DataRowState.Deleted).FirstOrDefault(AddressOf Me.HasLinkedOutcome)
       If rowTransaction IsNot Nothing Then
         transactionIdForLinkedClaim = rowTransaction.outcome_id
       End If
@@ -422,7 +422,7 @@ Partial Public Class AccountTransactionForm
     Dim CreditorClaimRow = Me.GetCreditorRegistryDS.CreditorClaim(0)
     Dim builder As New System.Text.StringBuilder()
     If (CreditorClaimRow.Istransaction_idNull() OrElse CreditorClaimRow.transaction_id = Guid.Empty OrElse CreditorClaimRow.transaction_id <> Me.GetTransactionIdForLinkedClaim) Then
-      Dim rowTransaction = GetCreditorRegistryDS.CreditorClaimHistory.Where(Function(row) row.RowState <> DataRowState.Deleted).FirstOrDefault(AddressOf Me.HasLinkedOutcomeFourth)
+      Dim rowTransaction = GetCreditorRegistryDS.CreditorClaimHistory.Where(Function(row) row.RowState <> DataRowState.Deleted).FirstOrDefault(AddressOf Me.HasLinkedOutcome)
       If rowTransaction IsNot Nothing Then
         If (Not ValidationContext.CurrencyIsValid(tbAmount) OrElse CType(tbAmount.Text, Double) <> Convert.ToDouble(rowTransaction.sum_paid)) Then
           builder.AppendFormat("сумма {0:#,0.00} руб.", rowTransaction.sum_paid)

@@ -7,6 +7,12 @@ Namespace CreditorClaims
 
 		Partial Friend NotInheritable Class CallbackCache
 
+			Friend Shared ReadOnly Instance As New CallbackCache()
+
+			Friend Function IsClaimNotDeleted(row As CreditorRegistryDS.CreditorClaimRow) As Boolean
+				Return row.RowState <> DataRowState.Deleted
+			End Function
+
 			''' <summary>
 			''' A deleted row's fields cannot be read, so this and the checks below keep only rows
 			''' that are not deleted, before any column is touched.

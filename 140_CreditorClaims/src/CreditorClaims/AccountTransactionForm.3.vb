@@ -56,6 +56,28 @@ Partial Public Class AccountTransactionForm
         End Get
     End Property
 
+    ''' <summary>
+    ''' The claim's history row written for this transaction.
+    ''' </summary>
+    Private Function MatchesLinkedOutcome(row As CreditorRegistryDS.CreditorClaimHistoryRow) As Boolean
+        Return Not row.Isaccount_transaction_idNull AndAlso row.account_transaction_id = GetTransactionIdForLinkedClaim
+    End Function
+
+    Private Function MatchesLinkedClaim(row As CreditorRegistryDS.CreditorClaimRow) As Boolean
+        Return row.claim_id = TransactionRow.cur_claim_id
+    End Function
+
+    ''' <summary>
+    ''' A debt whose debitor is the payer, matched by name as the 1C bank import matches it.
+    ''' </summary>
+    Private Function MatchesDebtor(row As DeptorsDebtDS.DeptorsDebtRow) As Boolean
+        Return row.DebitorName = tbPayer.Text
+    End Function
+
+    Private Sub ResetClaimsSelection()
+        cmbCurClaimsQueue.SelectionLength = 0
+    End Sub
+
     Public ReadOnly Property GetSelectionList As List(Of SelectionInfo)
         Get
             Return _selectionList

@@ -181,7 +181,7 @@ Partial Public Class AccountTransactionForm
             If _selectionList Is Nothing Then
                _selectionList = SelectionCollateralPropertyController.GetSelectionList(_manProcId)
                SelectionCollateralPropertyController.CheckAndSetSelectionInDBByClaimId(_selectionList, GetClaimRow.claim_id)
-               _selectionList.ForEach(Sub(selInfo) selInfo.IsSelectedFromOtherForm = GetSelectionList.Any(Function(otherSelInfo) otherSelInfo.Id = selInfo.Id))
+               _selectionList.ForEach(Sub(selInfo) selInfo.IsSelected = selInfo.InDB)
             End If
 
             cbMortgagedProperty.Checked = GetClaimRow.is_mortgaged_property

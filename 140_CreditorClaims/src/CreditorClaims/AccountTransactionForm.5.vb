@@ -300,7 +300,7 @@ Partial Public Class AccountTransactionForm
                                 Next
                             End If
                         Else
-                            Dim itemn = (From NameIdComboItem As NameIdComboItem In cmbAccountTarget.Items Where NameIdComboItem.Item2 = _accountId).FirstOrDefault
+                            Dim itemn = (From NameIdComboItem As NameIdComboItem In cmbAccountTarget.Items Where NameIdComboItem.ID = _accountId).FirstOrDefault
                             If itemn Is Nothing Then
                                 If cmbAccountTarget.SelectedIndex = -1 Then
                                     For i = 0 To cmbAccountTarget.Items.Count - 1

@@ -32,7 +32,7 @@ Partial Public Class AccountTransactionForm
 
             Dim claimHistory As CreditorRegistryDS.CreditorClaimHistoryRow
             claimHistory = GetCreditorRegistryDS.CreditorClaimHistory.Where(
-                AddressOf CallbackCache.Instance.IsClaimActive).FirstOrDefault(AddressOf MatchesLinkedClaimHistory)
+                AddressOf CallbackCache.Instance.IsClaimActive).FirstOrDefault(AddressOf MatchesLinkedOutcome)
 
             ' All syncs the four fields. The other kinds sync only the field the user just edited.
             Select Case fieldKind

@@ -27,7 +27,7 @@ Partial Public Class AccountTransactionForm
         If historyOnly Then
             Dim histRow = GetCreditorRegistryDS.CreditorClaimHistory _
                 .Where(AddressOf CallbackCache.Instance.IsClaimRecordActive) _
-                .FirstOrDefault(AddressOf MatchesLinkedOutcomeAlt)
+                .FirstOrDefault(AddressOf MatchesLinkedOutcome)
             If histRow IsNot Nothing Then
                 If histRow.date_paid <> transaction.payment_date Then
                     histRow.date_paid = transaction.payment_date
@@ -70,7 +70,7 @@ Partial Public Class AccountTransactionForm
             End If
             Dim changedRow = GetCreditorRegistryDS.CreditorClaimHistory _
                 .Where(AddressOf CallbackCache.Instance.IsClaimRowKept) _
-                .FirstOrDefault(AddressOf MatchesLinkedOutcomeAltTwo)
+                .FirstOrDefault(AddressOf MatchesLinkedOutcome)
             If changedRow IsNot Nothing AndAlso changedRow.RowState = DataRowState.Modified Then
                 CreditorClaimHistoryBO.Update(GetCreditorRegistryDS, _dbTransaction)
             End If
@@ -378,7 +378,7 @@ Partial Public Class AccountTransactionForm
 
             Dim TransID As Guid = Me.GetTransactionIdForLinkedClaim
 
-            Dim Histrow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf CallbackCache.Instance.IsClaimRowLive).FirstOrDefault(AddressOf MatchesLinkedOutcomeAltThree)
+            Dim Histrow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf CallbackCache.Instance.IsClaimRowLive).FirstOrDefault(AddressOf MatchesLinkedOutcome)
             If Histrow IsNot Nothing Then
                 TransID = Histrow.outcome_id
             End If
