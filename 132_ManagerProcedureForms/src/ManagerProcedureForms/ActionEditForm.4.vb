@@ -584,6 +584,34 @@ Namespace ManagerProcedureForms
             End If
         End Function
 
+        ''' <summary>
+        ''' The filters of the recipient and continue-reason lookups: the dotted parameter names in
+        ''' the cache, the hyphenated ones in a passed table (as ActionDocumentForm finds them).
+        ''' </summary>
+        Private NotInheritable Class RowFilters
+            Public Shared ReadOnly Instance As New RowFilters()
+
+            Public Function IsReportRecipientGridRow(row As Xceed.Grid.DataRow) As Boolean
+                Return row IsNot Nothing
+            End Function
+
+            Public Function IsReportRecipient(row As InternalDS.PropsRow) As Boolean
+                Return row.dataname = "object.employee"
+            End Function
+
+            Public Function IsReportRecipientName(row As InternalDS.PropsRow) As Boolean
+                Return row.dataname = "object-employee"
+            End Function
+
+            Public Function IsProcedureContinueReason(row As InternalDS.PropsRow) As Boolean
+                Return row.dataname = "decision.confirm_type"
+            End Function
+
+            Public Function IsProcedureContinueReasonName(row As InternalDS.PropsRow) As Boolean
+                Return row.dataname = "decision-confirm_type"
+            End Function
+        End Class
+
         Private Function HasMatchingGridRow() As Boolean
             Dim itemCopy As Xceed.Grid.DataRow = ctlParamGrid.Grid.DataRows.Cast(Of Xceed.Grid.DataRow)().FirstOrDefault(AddressOf RowFilters.Instance.IsReportRecipientGridRow)
             Return itemCopy IsNot Nothing
