@@ -571,6 +571,18 @@ Partial Public Class ActionEditForm
 
 #End Region
 
+    ''' <summary>
+    ''' The register of an archive document is its document's mail_type; an untyped document goes
+    ''' to the outgoing register when untypedAsOutgoing, as for a document registered from the list.
+    ''' The recipient starts empty for each document.
+    ''' </summary>
+    Private Sub ResolveArchiveRowParams(entry As MailRegistryEntry, ByRef mailType As Integer, ByRef fullName As String, ByRef address As String, untypedAsOutgoing As Boolean)
+        Dim document As DocumentDS.DocumentRow = DocumentBO.GetById(entry.OwnerId).Document(0)
+        mailType = If(document.Ismail_typeNull, If(untypedAsOutgoing, CInt(DBCommon.TypeDocument.mail_out), 0), CInt(document.mail_type))
+        fullName = String.Empty
+        address = String.Empty
+    End Sub
+
     Private Function GetSelectedArchiveRows(ByVal dg As DataGrid) As List(Of MailRegistryEntry)
 
         Dim selectedrows As New List(Of MailRegistryEntry)

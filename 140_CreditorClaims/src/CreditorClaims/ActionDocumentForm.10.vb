@@ -329,6 +329,17 @@ Namespace CreditorClaims
     ''' The current row is included even when it is not selected, so one row comes back when nothing
     ''' is selected. Every row of the bound table must be a DocumentArchiveRow, or the cast fails.
     ''' </summary>
+    ''' <summary>
+    ''' The register of an archive document is its document's mail_type; an untyped document goes
+    ''' to the outgoing register when untypedAsOutgoing. The recipient starts empty for each document.
+    ''' </summary>
+    Private Sub FillArchiveMailInfo(item As CachedProcedureInfo, ByRef mailType As Integer, ByRef contact As String, ByRef address As String, untypedAsOutgoing As Boolean)
+        Dim document As DocumentDS.DocumentRow = DocumentBO.GetById(item.ReferenceId).Document(0)
+        mailType = If(document.Ismail_typeNull, If(untypedAsOutgoing, CInt(DBCommon.TypeDocument.mail_out), 0), CInt(document.mail_type))
+        contact = String.Empty
+        address = String.Empty
+    End Sub
+
     Private Function GetSelectedArchiveItems(ByVal pdgSender As DataGrid) As List(Of CachedProcedureInfo)
       Dim SelectedRows As New List(Of CachedProcedureInfo)
 
