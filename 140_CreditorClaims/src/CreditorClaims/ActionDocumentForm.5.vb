@@ -255,7 +255,7 @@ Namespace CreditorClaims
                                 _NeedToCopyFile = False
                             End If
 
-                            planDocId = MoveDocumentToRegistry(documentGuid, FollowdocumentGuid, useDocumentIds, isThereAnyContact, needDocumentFromArchive, crdName, crdAdres)
+                            planDocId = CreateRegistryEntries(documentGuid, FollowdocumentGuid, useDocumentIds, isThereAnyContact, needDocumentFromArchive, crdName, crdAdres)
                             'Добавление или изменение данных в реестре исходящей корреспонденции
                             If planDocId IsNot Nothing AndAlso (planDocId.MailNumber <> "________________" And planDocId.MailNumber <> Nothing) AndAlso Not planDocId.MailOutId = Guid.Empty Then
                                 Dim mergeFields As New Dictionary(Of String, String)
