@@ -1,5 +1,5 @@
 Imports System.IO
-Imports GARTARO.Data.CS.ManagerProcedure.Report
+Imports GARTARO.ReportPreviewPersonal.Report
 Imports GARTARO.MassReport.Forms
 Imports GARTARO.MassReport.Interfaces
 Imports GARTARO.ReportPreviewPersonal.Report.Controllers
@@ -9,6 +9,7 @@ Imports OBVEVO.Common
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Domain.ManagerReportPreview.RestructuringPlan
+Imports OBVEVO.WebForms.Browsers
 Imports OBVEVO.WebForms.Helpers
 Imports OBVEVO.WebForms.Interfaces
 
@@ -167,7 +168,7 @@ Partial Public Class ManagerReportPreviewForm2
                                         End If
                                     End Using
                                     manProc = ManagerProcedureBO.GetByManProcId(main_doc_id).ManagerProcedure(0)
-                                    Return JsonConvert.SerializeObject(ManagerReportData.RestructPlanCollect(manProc))
+                                    Return JsonConvert.SerializeObject(ManagerReportData.RestructPlanCollect(manProc, _reportDate))
                                 End Function)
     End Function
 

@@ -9,10 +9,10 @@ Imports GARTARO.Data.CS.CustomMessageBox
 Imports GARTARO.Data.CS.FA.BO
 Imports GARTARO.Data.CS.FA.Controllers
 Imports GARTARO.Data.CS.FA.Forms
-Imports GARTARO.Data.CS.ManagerProcedure.Report
-Imports GARTARO.Data.CS.ManagerProcedure.Report.Forms
-Imports GARTARO.Data.CS.ManagerProcedure.Report.Helpers
-Imports GARTARO.Data.CS.ManagerProcedure.Report.Models
+Imports GARTARO.ReportPreviewPersonal.Report
+Imports GARTARO.ReportPreviewPersonal.Report.Forms
+Imports GARTARO.ReportPreviewPersonal.Report.Helpers
+Imports GARTARO.ReportPreviewPersonal.Report.Models
 Imports GARTARO.Data.CS.ManagerProcedure.SuggestionsVU.Controllers
 Imports GARTARO.Data.CS.ManagerProcedure.SuggestionsVU.Model
 Imports GARTARO.Data.CS.RegulationContacts.BO
