@@ -346,7 +346,7 @@ Public Class ManagerReportPreviewForm2
     ''' </summary>
     Private Function GetReportPreviewModel() As String
         Try
-            Return JsonConvert.SerializeObject(ManagerReportData.Prepare(main_doc_id, _reportDate))
+            Return JsonConvert.SerializeObject(ManagerReportData.PreparePersonal(main_doc_id, _reportDate))
 
         Catch ex As Exception
             logger.ErrorFormat($"Ошибка при подготовке данных для показа отчёта: {ex}")
@@ -520,7 +520,7 @@ Public Class ManagerReportPreviewForm2
                                Using subsidiaryForm As New FormSubsidiaryMain(DB.g_Connection, main_doc_id, bridge, CType(0, SubsidiaryTabs))
                                    subsidiaryForm.ShowDialog(Me)
                                End Using
-                               data = JsonConvert.SerializeObject(ManagerReportData.SubsidiaryDataCollect(main_doc_id))
+                               data = JsonConvert.SerializeObject(ManagerReportData.SubsidiaryDataCollect())
 
                            Case "OpenManagerProps"
                                Dim managerForm As New ManagerPropertiesForm(WorkspaceState.CurrentManagerId, False)
@@ -545,9 +545,9 @@ Public Class ManagerReportPreviewForm2
                                            ' value yields empty data.
                                            Select Case args.Data
                                                Case String.Empty
-                                                   data = JsonConvert.SerializeObject(ManagerReportData.CourtCaseDataCollect(baseManProc))
+                                                   data = JsonConvert.SerializeObject(ManagerReportData.CourtCaseDataCollect(baseManProc, _reportDate))
                                                Case "Restructuring"
-                                                   data = JsonConvert.SerializeObject(ManagerReportData.RestructPlanCollect(baseManProc))
+                                                   data = JsonConvert.SerializeObject(ManagerReportData.RestructPlanCollect(baseManProc, _reportDate))
                                                Case Else
                                                    data = String.Empty
                                            End Select
@@ -628,7 +628,7 @@ Public Class ManagerReportPreviewForm2
                                        ' The report is rebuilt for the chosen date, but
                                        ' _reportDate is left as it was. A later GetViewContent
                                        ' call without a date still uses the earlier one.
-                                       Dim reportInfo As Информация_для_отчета_АУ = ManagerReportData.Prepare(main_doc_id, DateTime.Parse(dateForm.ReportDateText))
+                                       Dim reportInfo As Информация_для_отчета_АУ = ManagerReportData.PreparePersonal(main_doc_id, DateTime.Parse(dateForm.ReportDateText))
                                        data = JsonConvert.SerializeObject(reportInfo)
                                    End If
                                End If
@@ -636,7 +636,7 @@ Public Class ManagerReportPreviewForm2
                            Case "OpenDebtorProps"
                                Dim debtorForm As New DebtorEditorDialog(baseManProc.manager_id, baseManProc.deptor_id, baseManProc.procedure_id)
                                If debtorForm.ShowDialog() = DialogResult.OK Then
-                                   data = JsonConvert.SerializeObject(ManagerReportData.DebtorDataCollect(baseManProc.manproc_id, baseManProc.deptor_id, baseManProc.procedure_id))
+                                   data = JsonConvert.SerializeObject(ManagerReportData.DebtorDataCollect(baseManProc, _reportDate))
                                End If
 
                            Case "OpenDebtorWorkersProps"
@@ -648,7 +648,7 @@ Public Class ManagerReportPreviewForm2
                            Case "OpenDebtorPropsAccountsTab"
                                Dim accountsForm As New DebtorEditorDialog(baseManProc.manproc_id, "DebtorAccountTab")
                                If accountsForm.ShowDialog() = DialogResult.OK Then
-                                   data = JsonConvert.SerializeObject(ManagerReportData.GetDebtorBankAccountsDataCollect(baseManProc.manproc_id, baseManProc.deptor_id))
+                                   data = JsonConvert.SerializeObject(ManagerReportData.GetDebtorBankAccountsDataCollect(baseManProc, _reportDate))
                                End If
 
                            Case "OpenDebtorBankCards"
@@ -730,7 +730,7 @@ Public Class ManagerReportPreviewForm2
                                        DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, main_doc_id, CType(245, DMStatisticSections), Nothing)
                                        faForm.SaveTo(faResults)
                                        reportResults = New РезультатыФинанализа()
-                                       reportResults.Ходатайствовать = New Ходатайствовать()
+                                       reportResults.Ходатайствовать = New GARTARO.ReportPreviewPersonal.Report.Models.Ходатайствовать()
                                        РезультатыФинанализа.CopyFromTo(faResults, reportResults)
                                        data = JsonConvert.SerializeObject(reportResults)
                                        Storage.StoreForManProcId(DB.g_Connection, main_doc_id, faResults)
@@ -739,7 +739,7 @@ Public Class ManagerReportPreviewForm2
 
                            Case "OpenManagerReportAttachedDocsForm"
                                baseManProc = ManagerProcedureBO.GetByManProcId(main_doc_id).ManagerProcedure(0)
-                               Using attachedDocsForm As New FormManagerReportAttachedDocs(main_doc_id, ManagerReportData.AttachedDocsCollect(baseManProc))
+                               Using attachedDocsForm As New FormManagerReportAttachedDocs(main_doc_id, ManagerReportData.AttachedDocsCollect(baseManProc, _reportDate))
                                    If attachedDocsForm.ShowDialog() = DialogResult.OK Then
                                        data = JsonConvert.SerializeObject(attachedDocsForm.ПриложенныеДокументы)
                                    End If
