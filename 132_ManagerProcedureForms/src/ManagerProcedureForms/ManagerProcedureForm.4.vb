@@ -370,14 +370,14 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Sub UnsubscribeMeasureEvents()
-            RemoveHandler _measureList.NewMeasureEvent, AddressOf OnNewMeasure
-            RemoveHandler _measureList.EditMeasureEvent, AddressOf OnEditMeasure
-            RemoveHandler _measureList.DeleteMeasureEvent, AddressOf OnDeleteMeasure
-            ' Clone was wired to OnEditMeasure, so it is detached with the same handler.
-            RemoveHandler _measureList.CloneMeasureEvent, AddressOf OnEditMeasure
-            RemoveHandler _measureList.OpenMailOutPropsEvent, AddressOf OnOpenMailOutProps
-            RemoveHandler _measureList.OpenNewMailInFormEvent, AddressOf OnOpenNewMailInForm
-            RemoveHandler _measureList.OpenMailInPropsEvent, AddressOf OnOpenMailInProps
+            RemoveHandler _measureList.NewMeasureEvent, AddressOf AddMeasure
+            RemoveHandler _measureList.EditMeasureEvent, AddressOf EditMeasure
+            RemoveHandler _measureList.DeleteMeasureEvent, AddressOf DeleteMeasure
+            ' Clone was wired to EditMeasure, so it is detached with the same handler.
+            RemoveHandler _measureList.CloneMeasureEvent, AddressOf EditMeasure
+            RemoveHandler _measureList.OpenMailOutPropsEvent, AddressOf OpenMeasureDialog
+            RemoveHandler _measureList.OpenNewMailInFormEvent, AddressOf AddDefaultMeasure
+            RemoveHandler _measureList.OpenMailInPropsEvent, AddressOf EditMeasureById
             _measureList.RemoveAllHandlers()
 
             ' Errors while detaching the subsidiary tab are ignored, for example when it is

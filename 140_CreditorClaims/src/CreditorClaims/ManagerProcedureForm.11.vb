@@ -227,7 +227,7 @@ Namespace ManagerProcedureForms
         ''' absent one leaves the value unchanged.
         ''' </summary>
         Public Class FormSettingFlagsState
-
+            Public Property FormSettingFlags As ProcedureOpenFlags
 
             Public Sub AddSettingFlag(ByVal flag As ProcedureOpenFlags)
                 FormSettingFlags = FormSettingFlags Or flag

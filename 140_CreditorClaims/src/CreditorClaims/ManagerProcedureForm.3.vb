@@ -53,7 +53,7 @@ Partial Public Class ManagerProcedureForm
     Private _generalTabReady As Boolean = False
     Private _isSubsidiaryLoaded As Boolean = False
     Private _additionalTabReady2 As Boolean = False
-    Private ViewState As New FormSettingFlagsState()
+    Friend ViewState As New FormSettingFlagsState()
     Private _attachedFilesPath As String = String.Empty
     Private _currentRatio As Double = 1.0
     ''' <summary>
