@@ -79,10 +79,20 @@ Namespace ManagerProcedureForms
         ''' The text of the message stored for the procedure's decree of this status.
         ''' </summary>
         Public Function GetEfrsbText(manProcId As Guid, status As Domain.ManagerProcedure.ProcedureFinishStatus, isRd As Boolean) As String Implements IProcedureStatusBridge.GetEfrsbText
-            Dim finishModel As New Domain.ManagerProcedure.ManagerProcedureFinishModel With {.ManProcId = manProcId, .ProcedureFinishStatus = status}
-            messageEfrsbModel = GetFillingMessageEfrsbModel(finishModel, GetArbitralDecreeType(status, isRd), MessageType.ArbitralDecree)
+            KeepMessageOfStatus(New Domain.ManagerProcedure.ManagerProcedureFinishModel With {.ManProcId = manProcId, .ProcedureFinishStatus = status}, isRd)
             Return GetEfrsbMessageText(status)
         End Function
+
+        ''' <summary>
+        ''' The kept message stays while it is the one of the status's decree; otherwise the
+        ''' procedure's stored demand of that decree, or a new one, is kept.
+        ''' </summary>
+        Private Sub KeepMessageOfStatus(finishModel As Domain.ManagerProcedure.ManagerProcedureFinishModel, isRd As Boolean)
+            Dim decreeType As ArbitralDecreeType = GetArbitralDecreeType(finishModel.ProcedureFinishStatus, isRd)
+            If messageEfrsbModel Is Nothing OrElse messageEfrsbModel.ArbitralDecreeType <> decreeType Then
+                messageEfrsbModel = GetFillingMessageEfrsbModel(finishModel, decreeType, MessageType.ArbitralDecree)
+            End If
+        End Sub
 
         ''' <summary>
         ''' The stored demand of the decree for the procedure, or a new one dated today; a stored
@@ -101,13 +111,11 @@ Namespace ManagerProcedureForms
         End Function
 
         ''' <summary>
-        ''' Saves the message kept by OpenEfrsbMessageDataForm as the procedure's demand of its
-        ''' decree, linked by the kept id. Nothing is saved while no message is kept.
+        ''' Saves the message of the finish status (the one OpenEfrsbMessageDataForm edited, when it
+        ''' is of that status) as the procedure's demand of its decree, linked by the kept id.
         ''' </summary>
         Public Sub CreateOrUpdateEfrsbDemand(model As Domain.ManagerProcedure.ManagerProcedureFinishModel, isRd As Boolean) Implements IProcedureStatusBridge.CreateOrUpdateEfrsbDemand
-            If messageEfrsbModel Is Nothing Then
-                Return
-            End If
+            KeepMessageOfStatus(model, isRd)
             Dim demands = _efrsbDemandDao.DoSelectCommandByManProcIdAndArbitraDecreeType(model.ManProcId, CShort(messageEfrsbModel.ArbitralDecreeType))
             If demands.EfrsbDemand.Count = 0 Then
                 Dim newRow = demands.EfrsbDemand.NewEfrsbDemandRow()
