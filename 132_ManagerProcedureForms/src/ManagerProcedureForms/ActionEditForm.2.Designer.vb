@@ -49,7 +49,7 @@ Partial Class ActionEditForm
         Me.chkDone = New System.Windows.Forms.CheckBox
         Me.Label4 = New System.Windows.Forms.Label
         Me.Panel9 = New System.Windows.Forms.Panel
-        Me.DocumentsList = New DocumentList
+        Me.DocumentsList = New ActionDocumentList
         Me.tabArchive = New System.Windows.Forms.TabPage
         Me.ctlArchiveGrid = New SingleClickEditGrid
         Me.Panel3 = New System.Windows.Forms.Panel

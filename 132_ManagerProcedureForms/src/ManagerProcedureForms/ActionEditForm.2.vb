@@ -21,7 +21,7 @@ Partial Public Class ActionEditForm
             Return _managerProcedureData
         End Get
     End Property
-    Private ReadOnly Property AMAState As AppSession
+    Private ReadOnly Property AMAState As WorkspaceState
         Get
             ' DirectCast throws InvalidCastException if the running controller is not a
             ' MainController.

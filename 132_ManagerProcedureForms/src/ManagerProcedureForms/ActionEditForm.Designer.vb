@@ -43,7 +43,7 @@ Partial Class ActionEditForm
     Friend WithEvents ToolBarButton6 As System.Windows.Forms.ToolBarButton
     Friend WithEvents btnCopyDocument As System.Windows.Forms.ToolBarButton
     Friend WithEvents ToolBarButton8 As System.Windows.Forms.ToolBarButton
-    Friend WithEvents DocumentsList As DocumentList
+    Friend WithEvents DocumentsList As ActionDocumentList
     Friend WithEvents lnkDeadlineMod As System.Windows.Forms.LinkLabel
     Friend WithEvents dpDeadline As OBVEVO.Common.DatePicker
     Friend WithEvents tipValidation As System.Windows.Forms.ToolTip

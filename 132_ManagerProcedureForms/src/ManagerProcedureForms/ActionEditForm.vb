@@ -82,7 +82,7 @@ Partial Public Class ActionEditForm
     Friend WithEvents _exportToolButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents _copyDocumentButton As System.Windows.Forms.ToolBarButton
     Friend WithEvents _printToolButton As System.Windows.Forms.ToolBarButton
-    Friend WithEvents _documentListView As DocumentList
+    Friend WithEvents _documentListView As ActionDocumentList
     Friend WithEvents _deadlineModLink As System.Windows.Forms.LinkLabel
     Friend WithEvents _deadlineDatePicker As OBVEVO.Common.DatePicker
     Friend WithEvents _validationTip As System.Windows.Forms.ToolTip
@@ -172,9 +172,9 @@ Partial Public Class ActionEditForm
     Private _hiddenProps As List(Of InternalDS.PropsRow) = Nothing
     Private _currentDocument As DocumentDS.DocumentRow = Nothing
     Private _gridSettings As GridSettings
-    Private _uiController As ActionView
-    Private _sorter As SortHelper
-    Private _archiveHelper As ArchiveHelper
+    Private _uiController As DocumentGridController
+    Private _sorter As DocumentGridView
+    Private _archiveHelper As DocumentGridState
 
     Public Sub New()
         InitializeComponent()
