@@ -243,7 +243,7 @@ Namespace OBVEVO.Interop
                         manProcRow,
                         managerRow,
                         debtorRow,
-                        Model.MessageType.ClaimDelivery,
+                        Model.MessageType.ReceivingCreditorDemand2,
                         claimInfo
                     )
 
@@ -260,7 +260,7 @@ Namespace OBVEVO.Interop
                         SetCaseAndInnData(debtorRow, manProcRow)
                         AddManagerParamsValue(managerRow, manProcRow)
 
-                        actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ClaimDelivery))
+                        actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ReceivingCreditorDemand2))
                         actionController.ParamsVault.AddData("MessageText", messageText)
                         actionController.ParamsVault.AddData("Claims", Controller.ControllerEFRSB.GetConvertedClaimsForEfrsbReceivingMessage(claims))
 
@@ -313,7 +313,7 @@ Namespace OBVEVO.Interop
 
                     Dim messageText = String.Empty
 
-                    Dim messageAdapter = New MessageAdapters.ClaimMessageAdapter2(manProcRow, managerRow, debtorRow, Model.MessageType.ClaimDelivery, dictResult)
+                    Dim messageAdapter = New MessageAdapters.ClaimMessageAdapter2(manProcRow, managerRow, debtorRow, Model.MessageType.ReceivingCreditorDemand2, dictResult)
 
                     Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, "Редактирование уведомления о получении требования кредитора")
                     If editForm.ShowDialog(mainForm) = DialogResult.OK Then
@@ -323,7 +323,7 @@ Namespace OBVEVO.Interop
                         SetCaseAndInnData(debtorRow, manProcRow)
                         AddManagerParamsValue(managerRow, manProcRow)
 
-                        actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ClaimDelivery))
+                        actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ReceivingCreditorDemand2))
                         actionController.ParamsVault.AddData("MessageText", messageText)
                         actionController.ParamsVault.AddData("Claims", Controller.ControllerEFRSB.GetConvertedClaimsForEfrsbReceivingMessage(dictResult))
                         OpenForm("Уведомление о получении требования кредитора")
@@ -379,7 +379,7 @@ Namespace OBVEVO.Interop
 
                     Dim messageText = String.Empty
 
-                    Dim messageAdapter = New MessageAdapters.ClaimMessageAdapter(manProcRow, managerRow, debtorRow, Model.MessageType.ClaimDelivery, claims)
+                    Dim messageAdapter = New MessageAdapters.ClaimMessageAdapter(manProcRow, managerRow, debtorRow, Model.MessageType.ReceivingCreditorDemand2, claims)
 
                     Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, "Редактирование уведомления о получении требования кредитора")
                     If editForm.ShowDialog(mainForm) = DialogResult.OK Then
@@ -389,7 +389,7 @@ Namespace OBVEVO.Interop
                         SetCaseAndInnData(debtorRow, manProcRow)
                         AddManagerParamsValue(managerRow, manProcRow)
 
-                        actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ClaimDelivery))
+                        actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ReceivingCreditorDemand2))
                         actionController.ParamsVault.AddData("MessageText", messageText)
                         actionController.ParamsVault.AddData("Claims", Controller.ControllerEFRSB.GetConvertedClaimsForEfrsbReceivingMessage(claims))
 
@@ -464,7 +464,7 @@ Namespace OBVEVO.Interop
                         Dim messageAdapter As New MessageAdapters.ClaimMessageAdapter(manProcRow,
                                                                                     managerRow,
                                                                                     debtorRow,
-                                                                                    Model.MessageType.ChangeInclusionClaimsRegistry,
+                                                                                    Model.MessageType.CreditorsDemandRegistered,
                                                                                     claims)
 
                         Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, "Редактирование сообщения о включении заявленных требований в реестр")
@@ -476,13 +476,13 @@ Namespace OBVEVO.Interop
                             SetCaseAndInnData(debtorRow, manProcRow)
                             AddManagerParamsValue(managerRow, manProcRow)
 
-                            actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ChangeInclusionClaimsRegistry))
+                            actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.CreditorsDemandRegistered))
                             actionController.ParamsVault.AddData("MessageText", messageText)
                             ' Inclusion messages use the general claim conversion, while receipt
                             ' notices use the receiving one.
                             actionController.ParamsVault.AddData("Claims", Controller.ControllerEFRSB.GetConvertedClaimsForEfrsbMessage(claims))
 
-                            OpenForm(Model.MessageType.ChangeInclusionClaimsRegistry.GetMessageName)
+                            OpenForm(Model.MessageTypeExtension.GetMessageName(Model.MessageType.CreditorsDemandRegistered))
                         End If
 
                     End If
@@ -519,7 +519,7 @@ Namespace OBVEVO.Interop
 
                 Dim messageText = String.Empty
                 Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(
-                    Model.MessageType.ProcedureSolution, manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.ProlongationProcedure, Nothing)
+                    Model.MessageType.ArbitralDecree, manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.ArbitralDecree29, Nothing)
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, "Редактирование сообщения о продлении процедуры")
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then
                     messageText = editForm.GetMessageText
@@ -590,7 +590,7 @@ Namespace OBVEVO.Interop
 
                 Dim messageText = String.Empty
                 Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(
-                    Model.MessageType.ProcedureSolution, manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.StatementAUApproved, Nothing)
+                    Model.MessageType.ArbitralDecree, manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.ArbitralDecree4, Nothing)
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, "Редактирование сообщения о судебном акте")
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then
                     messageText = editForm.GetMessageText
@@ -633,7 +633,7 @@ Namespace OBVEVO.Interop
                 ManagerProcedureBO.CheckDBNull(debtorRow, "middle_name", String.Empty),
                 ManagerProcedureBO.CheckDBNull(debtorRow, "last_name", String.Empty)
             )
-            Dim debtorPadezh As Domain.Declension.Padezh = If(isPhysical, Domain.Declension.Padezh.default, Domain.Declension.Padezh.child)
+            Dim debtorPadezh As Domain.Declension.Padezh = If(isPhysical, Domain.Declension.Padezh.Nominative, Domain.Declension.Padezh.Genitive)
 
             ' An empty name gives underscores. The check uses the raw name parts, while the
             ' declined form comes from the debtor's declension data.
@@ -1029,7 +1029,7 @@ Namespace OBVEVO.Interop
                 AddDeptorDataToElrolorLib(debtorId, isPhysical, managerId, procedureId)
 
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.AppraiserReport, manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.None, Nothing)
+                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.AssessmentReport, manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.None, Nothing)
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, "Редактирование отчета оценщика об оценке имущества должника")
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then
                     messageText = editForm.GetMessageText
@@ -1068,7 +1068,7 @@ Namespace OBVEVO.Interop
                 AddDeptorDataToElrolorLib(debtorId, isPhysical, managerId, procedureId)
 
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.PresenceAbsenceDeliberateBankruptcy, manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.None, Nothing)
+                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.DeliberateBankruptcy, manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.None, Nothing)
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, "Редактирование сообщения о наличии или об отсутствии признаков преднамеренного или фиктивного банкротства")
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then
                     messageText = editForm.GetMessageText
@@ -1119,8 +1119,8 @@ Namespace OBVEVO.Interop
                 ' with a rejected release. A court date of Date.MinValue is sent as an empty
                 ' string.
                 If procFinishInfo IsNot Nothing AndAlso
-                    procFinishInfo.ProcedureFinishStatus = Domain.ManagerProcedure.ProcedureFinishStatus.Closed AndAlso
-                    procFinishInfo.ReleaseType = Domain.ManagerProcedure.ReleaseType.Rejected Then
+                    procFinishInfo.ProcedureFinishStatus = Domain.ManagerProcedure.ProcedureFinishStatus.Completed AndAlso
+                    procFinishInfo.ReleaseType = Domain.ManagerProcedure.ReleaseType.NotAccepted Then
                     court = procFinishInfo.CourtName
                     actDate = If(procFinishInfo.CourtDate <> Date.MinValue, procFinishInfo.CourtDate.ToString("dd.MM.yyyy"), String.Empty)
 
@@ -1135,12 +1135,12 @@ Namespace OBVEVO.Interop
                 End If
 
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.ProcedureFinishMessageAdapter(Model.MessageType.ProcedureSolution,
+                Dim messageAdapter = New MessageAdapters.ProcedureFinishMessageAdapter(Model.MessageType.ArbitralDecree,
                                                                                        manProcRow,
                                                                                        managerRow,
                                                                                        debtorRow,
                                                                                        procFinishInfo,
-                                                                                       Model.ArbitralDecreeType.NotApplyExempt)
+                                                                                       Model.ArbitralDecreeType.ArbitralDecree24)
 
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, "Редактирование сообщения о неприменении правил об освобождении")
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then
@@ -1229,7 +1229,7 @@ Namespace OBVEVO.Interop
                 End If
 
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.SubsidiaryMessageAdapter(Model.MessageType.DeclarationPersonSusidiary, manProcRow, managerRow, debtorRow, subsidiaryList)
+                Dim messageAdapter = New MessageAdapters.SubsidiaryMessageAdapter(Model.MessageType.PersonResponsibilityDeclaration, manProcRow, managerRow, debtorRow, subsidiaryList)
                 ' No title is given, so the edit form uses its own default.
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False)
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then
@@ -1240,9 +1240,9 @@ Namespace OBVEVO.Interop
                     actionController.ParamsVault.AddData("ProcTypeReadable", manProcRow.p_shortname)
                     actionController.ParamsVault.AddData("MessageText", messageText)
 
-                    actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.DeclarationPersonSusidiary))
+                    actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.PersonResponsibilityDeclaration))
 
-                    OpenForm(Model.MessageType.DeclarationPersonSusidiary.GetMessageName)
+                    OpenForm(Model.MessageTypeExtension.GetMessageName(Model.MessageType.PersonResponsibilityDeclaration))
                 End If
             End If
         End Sub
@@ -1304,7 +1304,7 @@ Namespace OBVEVO.Interop
                 End If
 
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.SubsidiaryMessageAdapter(Model.MessageType.DoElrolorActPersonSubsidiary, manProcRow, managerRow, debtorRow, subsidiaryList)
+                Dim messageAdapter = New MessageAdapters.SubsidiaryMessageAdapter(Model.MessageType.PersonResponsibilityResult, manProcRow, managerRow, debtorRow, subsidiaryList)
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False)
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then
                     messageText = editForm.GetMessageText
@@ -1314,9 +1314,9 @@ Namespace OBVEVO.Interop
                     actionController.ParamsVault.AddData("ProcTypeReadable", manProcRow.p_shortname)
                     actionController.ParamsVault.AddData("MessageText", messageText)
 
-                    actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.DoElrolorActPersonSubsidiary))
+                    actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.PersonResponsibilityResult))
 
-                    OpenForm(Model.MessageType.DoElrolorActPersonSubsidiary.GetMessageName)
+                    OpenForm(Model.MessageTypeExtension.GetMessageName(Model.MessageType.PersonResponsibilityResult))
                 End If
             End If
         End Sub
@@ -1369,7 +1369,7 @@ Namespace OBVEVO.Interop
 
 
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.SubsidiaryMessageAdapter(Model.MessageType.ElrolorChangeCreditorChoiceRightSubsidiary,
+                Dim messageAdapter = New MessageAdapters.SubsidiaryMessageAdapter(Model.MessageType.ChangeCreditorChoiceRightSubsidiary,
                                                                                   manProcRow, managerRow, debtorRow, subsidiaryList)
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False,
                                                          "Редактирование сообщения о праве изменить способ распоряжения правом " &
@@ -1389,7 +1389,7 @@ Namespace OBVEVO.Interop
 
                     actionController.ParamsVault.AddData("ProcTypeReadable", manProcRow.p_shortname)
                     actionController.ParamsVault.AddData("MessageText", messageText)
-                    actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ElrolorChangeCreditorChoiceRightSubsidiary))
+                    actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ChangeCreditorChoiceRightSubsidiary))
 
                     OpenForm("Сообщение о праве изменить способ распоряжения правом " &
                              "требования о привлечении к субсидиарной ответственности")
@@ -1543,12 +1543,12 @@ Namespace OBVEVO.Interop
 
                 Dim title As String = "Редактирование сообщения о прекращении производства по делу"
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.ProcedureFinishMessageAdapter(Model.MessageType.ProcedureSolution,
+                Dim messageAdapter = New MessageAdapters.ProcedureFinishMessageAdapter(Model.MessageType.ArbitralDecree,
                                                                                        manProcRow,
                                                                                        managerRow,
                                                                                        debtorRow,
                                                                                        procFinishInfo,
-                                                                                       Model.ArbitralDecreeType.TerminationNonBankrupt)
+                                                                                       Model.ArbitralDecreeType.ArbitralDecree8)
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, title)
 
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then
@@ -1563,7 +1563,7 @@ Namespace OBVEVO.Interop
                     ' finish record. Otherwise the court comes from the procedure contact, and the
                     ' date and linked type stay empty.
                     If procFinishInfo IsNot Nothing AndAlso
-                        procFinishInfo.ProcedureFinishStatus = Domain.ManagerProcedure.ProcedureFinishStatus.Suspended Then
+                        procFinishInfo.ProcedureFinishStatus = Domain.ManagerProcedure.ProcedureFinishStatus.ProductionFinished Then
                         court = procFinishInfo.CourtName
                         actDate = If(procFinishInfo.CourtDate <> Date.MinValue, procFinishInfo.CourtDate.ToString("dd.MM.yyyy"), String.Empty)
                         ' LinkedType is the enum member name of Definition, not a display text.
@@ -1653,7 +1653,7 @@ Namespace OBVEVO.Interop
                     ' The decree date is passed as a Date value here, while most siblings pass a
                     ' string.
                     actionController.ParamsVault.AddData("DecreeDate", manProcRow.procedure_finish.Date)
-                    actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ProcedureSolution))
+                    actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(Model.MessageType.ArbitralDecree))
 
                     OpenForm("Сообщение о завершении процедуры")
 
@@ -1701,7 +1701,7 @@ Namespace OBVEVO.Interop
                 ' Only a closed procedure takes its court and date from the finish record.
                 ' Otherwise the court comes from the procedure contact and the date stays empty.
                 If procFinishInfo IsNot Nothing AndAlso
-                    procFinishInfo.ProcedureFinishStatus = Domain.ManagerProcedure.ProcedureFinishStatus.Closed Then
+                    procFinishInfo.ProcedureFinishStatus = Domain.ManagerProcedure.ProcedureFinishStatus.Completed Then
                     court = procFinishInfo.CourtName
                     actDate = If(procFinishInfo.CourtDate <> Date.MinValue, procFinishInfo.CourtDate.ToString("dd.MM.yyyy"), String.Empty)
 
@@ -1727,20 +1727,20 @@ Namespace OBVEVO.Interop
                 ' text empty.
                 Select Case procedureType
                     Case DBCommon.ManagerProcedureType.DebtRestructuring
-                        electronicNumber = Model.ArbitralDecreeType.CompletionReestrResolution
+                        electronicNumber = Model.ArbitralDecreeType.ArbitralDecree21
                         decreeType = "о завершении реструктуризации долгов гражданина"
                     Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor
-                        electronicNumber = Model.ArbitralDecreeType.CompletionProperty
+                        electronicNumber = Model.ArbitralDecreeType.ArbitralDecree25
                         decreeType = "о завершении реализации имущества гражданина"
                     Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.AbsentDebtorNew,
                          DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtor
-                        electronicNumber = Model.ArbitralDecreeType.CourtDecisionAbout
+                        electronicNumber = Model.ArbitralDecreeType.ArbitralDecree28
                         decreeType = "о завершении конкурсного производства"
                 End Select
 
                 Dim title As String = "Редактирование сообщения о завершении процедуры"
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.ProcedureFinishMessageAdapter(Model.MessageType.ProcedureSolution,
+                Dim messageAdapter = New MessageAdapters.ProcedureFinishMessageAdapter(Model.MessageType.ArbitralDecree,
                                                                                        manProcRow,
                                                                                        managerRow,
                                                                                        debtorRow,
@@ -1870,8 +1870,8 @@ Namespace OBVEVO.Interop
 
                 ' For a court decision with no matching act type, the user is warned but can still
                 ' edit and post the message.
-                If messageType = Model.MessageType.ProcedureSolution Then
-                    If judicialAct = Model.ArbitralDecreeType.None OrElse judicialAct = Model.ArbitralDecreeType.ProcedureSolution Then
+                If messageType = Model.MessageType.ArbitralDecree Then
+                    If judicialAct = Model.ArbitralDecreeType.None OrElse judicialAct = Model.ArbitralDecreeType.ArbitralDecreeEmpty Then
                         Alert.Info(ownerWindow, "Данный тип судебного акта не предусмотрен в текущей процедуре.")
                     End If
                 End If
@@ -1894,7 +1894,7 @@ Namespace OBVEVO.Interop
                     actionController.ParamsVault.AddData("MessageType", Controller.ControllerEFRSB.GetMessageType(messageType))
                     actionController.ParamsVault.AddData("MessageText", editForm.GetMessageText)
                     ' The vault receives the readable name of the act, not the enum value.
-                    actionController.ParamsVault.AddData("JudicialAct", judicialAct.GetArbitralDecreeName)
+                    actionController.ParamsVault.AddData("JudicialAct", Model.ArbitralDecreeTypeExtension.GetArbitralDecreeName(judicialAct))
 
                     OpenForm("Нереализованное сообщение")
                 End If
@@ -1922,7 +1922,7 @@ Namespace OBVEVO.Interop
             ' The court is the first contact with the procedure's contact_id, and this requires
             ' that contact to exist. Its name is put into the genitive for the phrase
             ' "Определением <court> от ...".
-            Dim deducedCourt As String = StringUtils.GetTextToPadezh(ContactBO.GetById(manProcRow.contact_id).Contact(0).lastname, Domain.Declension.Padezh.child)
+            Dim deducedCourt As String = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(ContactBO.GetById(manProcRow.contact_id).Contact(0).lastname, Domain.Declension.Padezh.Genitive)
 
             foundationStr.Append(deducedCourt)
 
@@ -2040,7 +2040,7 @@ Namespace OBVEVO.Interop
             If managerRow.IsmemberofNull OrElse String.IsNullOrEmpty(managerRow.memberof) Then
                 foundationStr.Append("____________")
             Else
-                foundationStr.Append(ManagerBO.GetSroNameToPadezh(managerRow.memberof, Domain.Declension.Padezh.child))
+                foundationStr.Append(ManagerBO.GetSroNameToPadezh(managerRow.memberof, Domain.Declension.Padezh.Genitive))
             End If
 
             foundationStr.Append(" (")
@@ -2072,13 +2072,13 @@ Namespace OBVEVO.Interop
                 Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                     ' isManagerIO selects the Sro variant of each manager kind. Procedure types
                     ' not listed here give None for either flag value.
-                    result = If(isManagerIO, ArbitrManagerType.AUSro, ArbitrManagerType.AU)
+                    result = If(isManagerIO, ArbitrManagerType.ActingTemporary, ArbitrManagerType.Temporary)
                 Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
-                    result = If(isManagerIO, ArbitrManagerType.ArbitrManagerSro, ArbitrManagerType.ArbitrManager)
+                    result = If(isManagerIO, ArbitrManagerType.ActingExternal, ArbitrManagerType.External)
                 Case DBCommon.ManagerProcedureType.AbsentDebtorNew, DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtor
-                    result = If(isManagerIO, ArbitrManagerType.LiquidationManagerSro, ArbitrManagerType.LiquidationManager)
+                    result = If(isManagerIO, ArbitrManagerType.ActingCompetitive, ArbitrManagerType.Competitive)
                 Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DebtRestructuring, DBCommon.ManagerProcedureType.DeceasedDebtor
-                    result = If(isManagerIO, ArbitrManagerType.FinManagerSro, ArbitrManagerType.FinManager)
+                    result = If(isManagerIO, ArbitrManagerType.ActingFinancial, ArbitrManagerType.Financial)
                 Case Else
                     result = ArbitrManagerType.None
             End Select
@@ -2091,29 +2091,29 @@ Namespace OBVEVO.Interop
 
             Select Case decreeType
                 Case "о введении внешнего управления"
-                    courtDecisionType = CourtDecisionType.ExternalGovernment
+                    courtDecisionType = CourtDecisionType.ExternalManagementIntroduction
                 Case "о введении наблюдения"
-                    courtDecisionType = CourtDecisionType.InstallationAbservation
+                    courtDecisionType = CourtDecisionType.ObservationIntroduction
                 Case "о признании обоснованным заявления о признании гражданина банкротом и введении реструктуризации его долгов"
-                    courtDecisionType = CourtDecisionType.SolvencyCitizen
+                    courtDecisionType = CourtDecisionType.IndividualRestructuringIntroduction
                 Case "о признании гражданина банкротом и введении реализации имущества гражданина"
-                    courtDecisionType = CourtDecisionType.BankruptcyCitizen
+                    courtDecisionType = CourtDecisionType.IndividualBankruptcyAndSaleOfProperty
                 Case "о признании должника банкротом и открытии конкурсного производства"
-                    courtDecisionType = CourtDecisionType.BankruptcyDebtor
+                    courtDecisionType = CourtDecisionType.BankruptcyAndCompetitiveProceedings
                 Case "об утверждении арбитражного управляющего"
-                    courtDecisionType = CourtDecisionType.AUApproval
+                    courtDecisionType = CourtDecisionType.ArbitrationManagerApproval
                 Case "о продлении срока процедуры"
-                    courtDecisionType = CourtDecisionType.ProcedureExtension
+                    courtDecisionType = CourtDecisionType.ProcedureTermExtension
                 Case "о прекращении производства по делу"
-                    courtDecisionType = CourtDecisionType.ProdProd
+                    courtDecisionType = CourtDecisionType.ProceedingsTermination
                 Case "о признании действий (бездействий) арбитражного управляющего незаконными"
-                    courtDecisionType = CourtDecisionType.DeclarationAUIllegal
+                    courtDecisionType = CourtDecisionType.ArbitrationManagerActionsIllegal
                 Case "о взыскании с арбитражного управляющего убытков в связи с неисполнением или ненадлежащим исполнением обязанностей"
-                    courtDecisionType = CourtDecisionType.AUFineArbitrCheet
+                    courtDecisionType = CourtDecisionType.ArbitrationManagerDamages
                 Case "о неприменении в отношении гражданина правила об освобождении от исполнения обязательств"
-                    courtDecisionType = CourtDecisionType.NotApplyExemption
+                    courtDecisionType = CourtDecisionType.IndividualNonDischargeFromObligations
                 Case "об освобождении или отстранении арбитражного управляющего"
-                    courtDecisionType = CourtDecisionType.AUDismissal
+                    courtDecisionType = CourtDecisionType.ArbitrationManagerRelease
                 Case Else
                     courtDecisionType = CourtDecisionType.None
             End Select
@@ -2268,25 +2268,25 @@ Namespace OBVEVO.Interop
                 Select Case procedureType
                     Case DBCommon.ManagerProcedureType.ExternalManagementNew, DBCommon.ManagerProcedureType.ExternalManagement
                         manProcType = "о введении внешнего управления"
-                        decreeType = Model.ArbitralDecreeType.IntroducingExternalManagement
+                        decreeType = Model.ArbitralDecreeType.ArbitralDecree1
                     Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                         manProcType = "о введении наблюдения"
-                        decreeType = Model.ArbitralDecreeType.IntroducingObservation
+                        decreeType = Model.ArbitralDecreeType.ArbitralDecree11
                     Case DBCommon.ManagerProcedureType.DebtRestructuring
                         manProcType = "о признании обоснованным заявления о признании гражданина банкротом и введении реструктуризации его долгов"
-                        decreeType = Model.ArbitralDecreeType.DebtRestruct
+                        decreeType = Model.ArbitralDecreeType.ArbitralDecree18
                     Case DBCommon.ManagerProcedureType.PropertyRealization, DBCommon.ManagerProcedureType.DeceasedDebtor
                         manProcType = "о признании гражданина банкротом и введении реализации имущества гражданина"
-                        decreeType = Model.ArbitralDecreeType.CitizenBankrutcy
+                        decreeType = Model.ArbitralDecreeType.ArbitralDecree19
                     Case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew, DBCommon.ManagerProcedureType.AbsentDebtorNew,
                          DBCommon.ManagerProcedureType.CompetitiveProceedings, DBCommon.ManagerProcedureType.AbsentDebtor
                         manProcType = "о признании должника банкротом и открытии конкурсного производства"
-                        decreeType = Model.ArbitralDecreeType.DeclareBankruptAndOpenBankruptcyProc
+                        decreeType = Model.ArbitralDecreeType.ArbitralDecree7
                 End Select
 
 
                 Dim messageText As String = String.Empty
-                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.ProcedureSolution, manProcRow, managerRow, debtorRow, decreeType, Nothing)
+                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.ArbitralDecree, manProcRow, managerRow, debtorRow, decreeType, Nothing)
                 Dim messageForm As New FormElrolorMessageEdit(messageAdapter, False, "Редактирование сообщения о введении процедуры")
                 If messageForm.ShowDialog(mainForm) <> Windows.Forms.DialogResult.OK Then
                     Exit Sub
@@ -2494,7 +2494,7 @@ Namespace OBVEVO.Interop
             Dim procedureType As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(manProcRow.procedure_id)
 
             Dim result As New Text.StringBuilder()
-            Dim managerProcedureType As String = ManagerTitleController.GetTitle(manProcRow, Domain.Declension.Padezh.default, False, True)
+            Dim managerProcedureType As String = ManagerTitleController.GetTitle(manProcRow, Domain.Declension.Padezh.Nominative, False, True)
 
             result.Append("Предметом торгов является следующее имущество: ")
 
@@ -2763,8 +2763,8 @@ Namespace OBVEVO.Interop
 
                 Dim title As String = "Редактирование сообщения об удовлетворении заявлений третьих лиц о намерении погасить обязательства должника"
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.ProcedureSolution,
-                                                                            manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.SatisfactionApplicationsOfDebtor, Nothing)
+                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.ArbitralDecree,
+                                                                            manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.ArbitralDecree17, Nothing)
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, title)
 
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then
@@ -2819,8 +2819,8 @@ Namespace OBVEVO.Interop
 
                 Dim title As String = "Редактирование сообщения о взыскании с арбитражного управляющего убытков"
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.ProcedureSolution,
-                                                                            manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.CollectionFromAU, Nothing)
+                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.ArbitralDecree,
+                                                                            manProcRow, managerRow, debtorRow, Model.ArbitralDecreeType.ArbitralDecree23, Nothing)
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, title)
 
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then
@@ -2875,11 +2875,11 @@ Namespace OBVEVO.Interop
 
                 Dim title As String = "Редактирование сообщения о признании действий (бездействий) арбитражного управляющего незаконными"
                 Dim messageText = String.Empty
-                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.ProcedureSolution,
+                Dim messageAdapter = New MessageAdapters.BaseMessageAdapter(Model.MessageType.ArbitralDecree,
                                                                             manProcRow,
                                                                             managerRow,
                                                                             debtorRow,
-                                                                            Model.ArbitralDecreeType.IllegalAU, Nothing)
+                                                                            Model.ArbitralDecreeType.ArbitralDecree22, Nothing)
                 Dim editForm As New FormElrolorMessageEdit(messageAdapter, False, title)
 
                 If editForm.ShowDialog(mainForm) = DialogResult.OK Then

@@ -1,17 +1,9 @@
 using GARTARO.NameDeclension.Core;
-using Interop.Elrolor.Controller.Common;
 using Interop.Elrolor.Model.CreditorClaim;
 using log4net;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.ContactAgent;
-using OBVEVO.Data.Efrsb;
-using OBVEVO.Data.Efrsb.Common;
-using OBVEVO.Data.Efrsb.Controllers;
-using OBVEVO.Data.Efrsb.Info;
-using OBVEVO.Data.Efrsb.Messages;
-using OBVEVO.Data.Efrsb.RecognizeMessage;
 using OBVEVO.Data.ManagerProcedure.Controllers;
 using OBVEVO.Domain.Declension;
 using OBVEVO.Domain.Efrsb;

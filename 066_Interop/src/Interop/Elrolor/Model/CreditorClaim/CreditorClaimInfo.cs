@@ -22,6 +22,10 @@ namespace Interop.Elrolor.Model.CreditorClaim
 
         public string OccurrenceReason { get; set; }
 
+        public string OccurrenceReasonDocNumber { get; set; }
+
+        public DateTime? OccurenceReasonDocDate { get; set; }
+
         public string InclusionReason { get; set; }
 
         public string ObligationType { get; set; }
