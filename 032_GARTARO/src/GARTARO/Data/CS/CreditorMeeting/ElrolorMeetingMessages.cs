@@ -156,7 +156,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 manRow,
                 debRow,
                 curAssembly.GetAssemblyRow,
-                Interop.Elrolor.Model.MessageType.CreditorMeetingMessage, 
+                Interop.Elrolor.Model.MessageType.Meeting2, 
                 isPhysical), false, "Редактирование сообщения о собрании кредиторов");
 
             if (elrolorMessageEdit.ShowDialog(mainForm) == DialogResult.OK)
@@ -291,7 +291,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 manRow,
                 debRow,
                 curAssembly.GetAssemblyRow,
-                Interop.Elrolor.Model.MessageType.CreditorMeetingResultMessage,
+                Interop.Elrolor.Model.MessageType.MeetingResult,
                 false), false, "Редактирование сообщения о результате проведения СК");
             
             // Cancelling returns before the controller is created or any authorization data is
@@ -342,7 +342,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             // This reads the raw row flag rather than the IsAbsentee property used elsewhere.
             if (curAssembly.GetAssemblyRow.is_absentee)
             {
-                messageAdapter = new BaseMessageAdapter(Interop.Elrolor.Model.MessageType.CreditorMeetingCommitteMessage,
+                messageAdapter = new BaseMessageAdapter(Interop.Elrolor.Model.MessageType.Committee2,
                         manProcRow,
                         manRow,
                         debRow);
@@ -355,7 +355,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     manRow,
                     debRow,
                     curAssembly.GetAssemblyRow,
-                    Interop.Elrolor.Model.MessageType.CreditorMeetingCommitteMessage,
+                    Interop.Elrolor.Model.MessageType.Committee2,
                     false);
             }
             var elrolorMessageEdit = new FormElrolorMessageEdit(
@@ -413,7 +413,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             var isAbsent = false;
             if (curAssembly.GetAssemblyRow.is_absentee)
             {
-                messageAdapter = new BaseMessageAdapter(Interop.Elrolor.Model.MessageType.CreditorMeetingCommitteMessageResult,
+                messageAdapter = new BaseMessageAdapter(Interop.Elrolor.Model.MessageType.CommitteeResult,
                         manProcRow,
                         manRow,
                         debRow);
@@ -426,7 +426,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     manRow,
                     debRow,
                     curAssembly.GetAssemblyRow,
-                    Interop.Elrolor.Model.MessageType.CreditorMeetingCommitteMessageResult,
+                    Interop.Elrolor.Model.MessageType.CommitteeResult,
                     false);
             }
 
@@ -492,7 +492,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 manRow,
                 debRow,
                 curAssembly.GetAssemblyRow,
-                Interop.Elrolor.Model.MessageType.WorkerMeetingMessage, 
+                Interop.Elrolor.Model.MessageType.MeetingWorker2, 
                 false), false, "Редактирование сообщения о собрании работников, бывших работников должника");
 
             if (elrolorMessageEdit.ShowDialog(mainForm) == DialogResult.OK)
@@ -543,7 +543,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 manRow,
                 debRow,
                 curAssembly.GetAssemblyRow,
-                Interop.Elrolor.Model.MessageType.WorkerMeetingMessageResult,
+                Interop.Elrolor.Model.MessageType.MeetingWorkerResult,
                 false
             ), false, "Редактирование сообщения о результате собрания работников");
 
@@ -571,7 +571,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             // The total is taken over worker-type claims as of the moment of the call, so running
             // this again later can give a different sum. It is formatted with the current culture.
             elrolorActionController.ParamsVault.AddData("Summ",
-                OBVEVO.Data.BO.CreditorClaimBO.GetTotalClaimSumInQueue(manProcRow.manproc_id, (byte) CreditorType.Worker, DateTime.Now)
+                OBVEVO.Data.BO.CreditorClaimBO.GetTotalClaimSumInQueue(manProcRow.manproc_id, (byte) OBVEVO.Common.Settings.Queue.Two, DateTime.Now)
                     .ToString());
 
             OBVEVO.Interop.Elrolor.OpenForm("Сведения о решениях, принятых собранием работников, бывших работников должника", owner);
@@ -608,7 +608,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 manRow,
                 debRow,
                 curAssembly.GetAssemblyRow,
-                Interop.Elrolor.Model.MessageType.CreditorBuilderMeetingMessage,
+                Interop.Elrolor.Model.MessageType.MeetingParticipantsBuilding2,
                 false), false, "Редактирование уведомления о проведении собрания участников строительства");
 
             if (elrolorMessageEdit.ShowDialog(mainForm) == DialogResult.OK)
@@ -663,7 +663,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 manRow,
                 debRow,
                 curAssembly.GetAssemblyRow,
-                Interop.Elrolor.Model.MessageType.CreditorBuilderMeetingMessageResult,
+                Interop.Elrolor.Model.MessageType.MeetingPartBuildResult,
                 false), false, "Редактирование сообщения о результатах собрания участников строительства");
 
             if (elrolorMessageEdit.ShowDialog(mainForm) == DialogResult.OK)
