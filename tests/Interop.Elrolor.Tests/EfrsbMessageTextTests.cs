@@ -129,4 +129,24 @@ public class EfrsbMessageTextTests : IDisposable
         Assert.Equal("Нет", (string)second["SecurityCollateralText"]);
         Assert.False((bool)second["IsArrearsWagesSeverancePay"]);
     }
+
+    [Fact]
+    public void ReceiptNoticeOfACreditorStatementQuotesItsGroundDocument()
+    {
+        var manProc = ManagerProcedureBO.GetById(Manager, PropertyRealization, Debtor).ManagerProcedure[0];
+        var creditor = new ContactDS().Contact.NewContactRow();
+        creditor.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company);
+        creditor.lastname = "ООО «Ромашка»";
+        creditor.inn = "7701234567";
+        creditor.ogrn = "1027700132195";
+        var claim = new CreditorClaimInfo { ContactRow = creditor, Sum = 1500m, ReceivingDate = new DateTime(2023, 6, 5),
+            OccurrenceReason = "Договор займа.", OccurrenceReasonDocNumber = "15", OccurenceReasonDocDate = new DateTime(2023, 2, 2) };
+
+        string text = new ClaimMessageAdapterForCreditorStatement(manProc, ManagerBO.GetById(Manager).Manager[0], DeptorBO.GetById(Debtor).Deptor[0],
+            MessageType.ReceivingCreditorDemand2, claim).GetMessageText();
+
+        Assert.StartsWith("Решением Арбитражного суда Московской области от 01.03.2023 г.", text);
+        Assert.Contains("о получении требования кредитора ООО «Ромашка» (ИНН 7701234567, ОГРН 1027700132195) на общую сумму 1", text);
+        Assert.Contains("Основание возникновения: Договор займа, № 15 от 02.02.2023. Дата получения требования: 05.06.2023.", text);
+    }
 }
