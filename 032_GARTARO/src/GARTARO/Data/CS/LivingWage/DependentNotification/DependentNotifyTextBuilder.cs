@@ -34,11 +34,11 @@ namespace GARTARO.Data.CS.LivingWage.DependentNotification
 			{
 				return;
 			}
-			LivingWageTypes dependent = LivingWageTypes.Dependent;
-			LivingWageTypes participant = LivingWageTypes.Participant;
-			NotificationReachAge eighteenYears = NotificationReachAge.EighteenYears;
-			NotificationReachAge twentyThreeYears = NotificationReachAge.TwentyThreeYears;
-			NotificationReachAge none = NotificationReachAge.None;
+			LivingWageTypes dependent = LivingWageTypes.Full;
+			LivingWageTypes participant = LivingWageTypes.Half;
+			NotificationReachAge eighteenYears = NotificationReachAge.Age18;
+			NotificationReachAge twentyThreeYears = NotificationReachAge.Age23;
+			NotificationReachAge none = NotificationReachAge.NoNotify;
 			foreach (DebtorFamilyModel dependent2 in dependents)
 			{
 				// Only dependents or participants that have a notification age set and a passport

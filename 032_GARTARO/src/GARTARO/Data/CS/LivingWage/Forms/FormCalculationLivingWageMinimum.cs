@@ -7,14 +7,11 @@ using Newtonsoft.Json;
 using OBVEVO.Analytics;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.Dictionaries;
 using OBVEVO.WebForms;
 using OBVEVO.WebForms.Helpers;
 using OBVEVO.WebForms.Interfaces;
-using OBVEVO.WebForms.Service;
 using System.Collections.Generic;
 using System.Collections;
-using Efrsb.BankruptcyRegistration;
 using System.Dynamic;
 using System.Web.Script.Serialization;
 using GARTARO.Debtor.Main.DebtorFamily.Data;
@@ -288,11 +285,11 @@ namespace GARTARO.Data.CS.LivingWage.Forms {
 
             foreach (var model in famalyList)
             {
-                if (model.LivingWageType == LivingWageTypes.FULL)
+                if (model.LivingWageType == LivingWageTypes.Full)
                 {
                     countHalf++;
                 }
-                else if (model.LivingWageType == LivingWageTypes.HALF)
+                else if (model.LivingWageType == LivingWageTypes.Half)
                 {
                     countFull++;
                 }

@@ -1,4 +1,3 @@
-using Morpher;
 using Newtonsoft.Json;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
@@ -6,8 +5,6 @@ using OBVEVO.Domain;
 using gartaro.datamart;
 using OBVEVO.Domain.Debtor;
 using OBVEVO.Domain.Debtor.ReceivingPayments;
-using GARTARO.Domain.DocTemplate;
-using GARTARO.Domain.Manager.Managers;
 using OBVEVO.WebForms;
 using OBVEVO.WebForms.Browsers;
 using OBVEVO.WebForms.Helpers;
@@ -27,14 +24,10 @@ using OBVEVO.Common;
 using OBVEVO.Common.CS;
 using OBVEVO.Common.CS.UI.Dialogs;
 using OBVEVO.Interop;
-using gartaro.datamart.Client;
-using OBVEVO.Domain.Doc;
+using SubLevelBase = gartaro.datamart.Client.SubLevelBase;
 using OBVEVO.Domain.SaveToPathDocument;
 using System.IO;
-using OBVEVO.Domain.DebtorPersonalDataProcessing;
 using GARTARO.Data.CS;
-using OBVEVO.Domain.Doc.AndroidDoc;
-using GARTARO.Data.CS.TypicalFinReport.Data;
 using GARTARO.Domain;
 using OBVEVO.Domain.Mails;
 using GARTARO.Data.CS.CustomMessageBox;
@@ -236,7 +229,7 @@ namespace GARTARO.Data.CS.LivingWage.Forms
                 var text = textBuilder.GetText(dependents);
                 if (!String.IsNullOrEmpty(text))
                 {
-                    Icon icon = WinAPIWrapper.GetSystemIcon(MessageBoxIcon.Information);
+                    Icon icon = OBVEVO.Common.WinAPIWrapper.GetSystemIcon(MessageBoxIcon.Information);
                      
                     var customMes = new FormMessageCustomButtons(text, Application.ProductName,
                      "Открыть данные об иждивенцах", "Пропустить", null, icon, 450, false);
@@ -252,7 +245,7 @@ namespace GARTARO.Data.CS.LivingWage.Forms
                         var ogrn = debtor.ogrn;
                         var snils = debtor.snils;
 
-                        DMStatisticSender.Instance.SendStatistic(inn, ogrn, snils, DMStatisticSections.DebtorPhysicalProps);
+                        DMStatisticSender.Instance.SendStatistic(inn, ogrn, snils, Interop.Datamart.DMStatisticSections.OpenDebtorPhysicalTabFromDependentWarning);
 
                         // A non-empty reply replaces the record with the refreshed one from the
                         // properties window. An empty or null reply keeps the original record.

@@ -34,7 +34,7 @@ namespace GARTARO.Data.CS.LivingWage.Model
 			};
 			if (deptorRow.is_employable)
 			{
-				debtorLivingWageInfo.EmployeeStatus = EmployeeStatus.Employee;
+				debtorLivingWageInfo.EmployeeStatus = EmployeeStatus.Employable;
 			}
 			if (deptorRow.is_pensioner)
 			{
@@ -42,7 +42,7 @@ namespace GARTARO.Data.CS.LivingWage.Model
 			}
 			switch (debtorLivingWageInfo.EmployeeStatus)
 			{
-			case EmployeeStatus.Employee:
+			case EmployeeStatus.Employable:
 				debtorLivingWageInfo.DebtorLivingWageSum = employeeSum;
 				break;
 			case EmployeeStatus.Pensioner:
@@ -62,14 +62,14 @@ namespace GARTARO.Data.CS.LivingWage.Model
 				DebtorFamilyDAO debtorFamilyDAO2 = debtorFamilyDAO;
 				foreach (DebtorFamilyModel item in debtorFamilyDAO2.GetDependentsByDebtorId(deptorRow.deptor_id, null))
 				{
-					if (item.LivingWageType == LivingWageTypes.Dependent)
+					if (item.LivingWageType == LivingWageTypes.Full)
 					{
 						// Each dependent adds the full infant sum, and each participant adds half.
 						// For example, with an infant sum of 15000, two dependents and one
 						// participant give 37500.
 						debtorLivingWageInfo.DependentLivingWageSum += infantSum;
 					}
-					if (item.LivingWageType == LivingWageTypes.Participant)
+					if (item.LivingWageType == LivingWageTypes.Half)
 					{
 						debtorLivingWageInfo.DependentLivingWageSum += infantSum / 2m;
 					}
@@ -93,7 +93,7 @@ namespace GARTARO.Data.CS.LivingWage.Model
 				PaymentReceiver paymentReceiver2 = JsonConvert.DeserializeObject<PaymentReceiver>(deptorRow.living_wage_requisites);
 				// For a deposit card or an account, the payee name is the debtor's own name; for
 				// other transfer kinds it comes from the stored requisites.
-				if (paymentReceiver.TransferKind == TransferKindEnum.DepositCard || paymentReceiver.TransferKind == TransferKindEnum.Account)
+				if (paymentReceiver.TransferKind == TransferKindEnum.CashForDebtor || paymentReceiver.TransferKind == TransferKindEnum.PermissonFund)
 				{
 					paymentReceiver.Name = StringUtils.FullName(deptorRow.first_name, deptorRow.Ismiddle_nameNull() ? null : deptorRow.middle_name, deptorRow.last_name);
 				}
@@ -103,7 +103,7 @@ namespace GARTARO.Data.CS.LivingWage.Model
 				}
 				// For an account transfer, bank details are read from the debtor's type 1 account
 				// and its bank contact, not from the stored JSON.
-				if (paymentReceiver.TransferKind == TransferKindEnum.Account)
+				if (paymentReceiver.TransferKind == TransferKindEnum.PermissonFund)
 				{
 					paymentReceiver.NameDeclension = DebtorDeclension.GetFullNameDeclension(deptorRow);
 					DeptorAccountDS.DeptorAccountRow deptorAccountRow = DeptorAccountBO.GetByDeptorIdAndAccountType(deptorRow.deptor_id, 1).DeptorAccount.FirstOrDefault();
