@@ -178,6 +178,12 @@ Partial Module DBCommon
         ''' <summary>The groups the financial analysis leaves out of the debtor's assets (032 InfoAboutTheFAConditionController); no system row stands for them in the schema.</summary>
         CargoDDS = 83
         InvestmensPropertyDDS = 84
+        ''' <summary>
+        ''' The deposit groups whose items the action log describes by name, sum and currency only (032 ActionLogHelper);
+        ''' no system row stands for them in the schema, and their numbers are fixed by nothing else.
+        ''' </summary>
+        DEPOSITFINANCIAL = 85
+        DEPOSITSECURITIES = 86
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>

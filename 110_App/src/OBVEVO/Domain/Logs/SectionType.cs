@@ -49,5 +49,12 @@ namespace OBVEVO.Domain.Logs
 
         [LogInfo("Банковские карты")]
         BankCards,
+
+        /// <summary>
+        /// The mass-media publications of the register (032 MassMediaController); its stored label is written here,
+        /// nothing else names one.
+        /// </summary>
+        [LogInfo("Публикации в СМИ")]
+        MassMediaPublications,
     }
 }

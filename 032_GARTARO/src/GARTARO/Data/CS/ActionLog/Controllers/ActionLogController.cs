@@ -51,7 +51,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
                     // string.
                     LogsController.RecordNewLogInfo(
                         manProcId, userId, description,
-                        SectionType.AssetManagement.GetDatabaseValue(), info,
+                        SectionType.BankruptcyEstate.GetDatabaseValue(), info,
                         "ItemList", itemListRow.item_id,
                         Guid.Empty, new DateTime(0), string.Empty
                     );
@@ -84,7 +84,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
                 {
                     string description = LogDescriptionHelper.GetLogDescription(debtorDebtRow, actionType);
                     LogsController.RecordNewLogInfo(manProcId, userId, description,
-                        SectionType.AssetManagement.GetDatabaseValue(),
+                        SectionType.BankruptcyEstate.GetDatabaseValue(),
                         info,
                        "ItemList", debtorDebtRow.ID,
                        Guid.Empty, new DateTime(0), string.Empty);
@@ -115,7 +115,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
                 {
                     string description = LogDescriptionHelper.GetLogDescription(newInfo, actionType);
                     LogsController.RecordNewLogInfo(manProcId, userId, description,
-                        SectionType.CashAccount.GetDatabaseValue(),
+                        SectionType.BankAccounts.GetDatabaseValue(),
                         info,
                         "DebtorAccount", newInfo.deptor_account_id,
                         Guid.Empty, new DateTime(0), string.Empty);

@@ -146,10 +146,10 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             }
             // Cadastral data exists only for these real-estate system groups. It is stored as JSON
             // on the row.
-            if (currentType == SystemItemGroups.REDLIVINGPROPERTY
-                || currentType == SystemItemGroups.REDLANDPLOT
-                || currentType == SystemItemGroups.REDLEAVEDASSET
-                || currentType == SystemItemGroups.REDCOMMERCIALPROPERTY)
+            if (currentType == SystemItemGroups.Жилое
+                || currentType == SystemItemGroups.Земельный_участок
+                || currentType == SystemItemGroups.Здание_сооружение
+                || currentType == SystemItemGroups.Помещение)
             {
                 if (!itemRow.IsjsonNull() && !string.IsNullOrEmpty(itemRow.json))
                 {
@@ -329,11 +329,11 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
                         LogDescriptionHelper.AppendSeparated(sbChanges, FORMAT_CHANGES_CURRENCY, "сумма", oldSum, currentSum);
                     }
                     
-                    string oldValuta = oldItemRow.IsvalutaNull() ? string.Empty : oldItemRow.valuta;
+                    string oldDepositValuta = oldItemRow.IsvalutaNull() ? string.Empty : oldItemRow.valuta;
                     string currentValuta = itemRow.IsvalutaNull() ? string.Empty : itemRow.valuta;
-                    if (oldValuta != currentValuta)
+                    if (oldDepositValuta != currentValuta)
                     {
-                        LogDescriptionHelper.AppendSeparated(sbChanges, FORMAT_CHANGES, "валюта", oldValuta, currentValuta);
+                        LogDescriptionHelper.AppendSeparated(sbChanges, FORMAT_CHANGES, "валюта", oldDepositValuta, currentValuta);
                     }
 
                     if (sbChanges.Length > 0)
@@ -400,8 +400,8 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
                 LogDescriptionHelper.AppendSeparated(sbResult, "Инвентарный номер: {0}", inventoryReport);
             }
             // A null year is compared as 0 and printed as 0 in the change text.
-            short oldMadeYear = oldItemRow.Ismade_yearNull() ? (short)0 : oldItemRow.made_year;
-            short madeYear = itemRow.Ismade_yearNull() ? (short)0 : itemRow.made_year;
+            int oldMadeYear = oldItemRow.Ismade_yearNull() ? 0 : oldItemRow.made_year;
+            int madeYear = itemRow.Ismade_yearNull() ? 0 : itemRow.made_year;
             if (oldMadeYear != madeYear)
             {
                 LogDescriptionHelper.AppendSeparated(sbChanges, FORMAT_CHANGES, "год выпуска", oldMadeYear, madeYear);
@@ -443,10 +443,10 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
             // removed JSON blob logs no cadastral difference.
             if (currentType == oldType)
             {
-                if (currentType == SystemItemGroups.REDLIVINGPROPERTY
-                    || currentType == SystemItemGroups.REDLANDPLOT
-                    || currentType == SystemItemGroups.REDLEAVEDASSET
-                    || currentType == SystemItemGroups.REDCOMMERCIALPROPERTY)
+                if (currentType == SystemItemGroups.Жилое
+                    || currentType == SystemItemGroups.Земельный_участок
+                    || currentType == SystemItemGroups.Здание_сооружение
+                    || currentType == SystemItemGroups.Помещение)
                 {
                     if (
                         !itemRow.IsjsonNull() && !oldItemRow.IsjsonNull()
