@@ -622,6 +622,15 @@ namespace Interop.Datamart
         // 032 GARTARO.Data.CS: the EFRSB message form: its settings dialog, its preview, its additional-info text
         DMEfrsbAnswerDlg,
         DMEfrsbAnswerPreview,
-        DMEfrsbAnswerDlgAdditionalInfoTextBox
+        DMEfrsbAnswerDlgAdditionalInfoTextBox,
+        // 032 GARTARO.Data.CS: the debtor account form: the special account's purpose chosen (makings, mortgage, confiscated building,
+        // the manager's reward, claims repayment), a further mortgage account, an account chosen from those the state blocked
+        sa_SpecialAccountsSelectMakings,
+        sa_SpecialAccountsSelectMortgage,
+        sa_SpecialAccountSelectedConfiscatedBuilding,
+        sa_SpecialAccountSelectedRewardAU,
+        sa_SpecialAccountSelectedClaimsRepayment,
+        psSpecialAccountOnNotice,
+        sa_SpecialAccountSelectedFromBlockedByState
     }
 }

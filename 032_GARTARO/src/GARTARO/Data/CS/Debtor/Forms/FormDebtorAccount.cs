@@ -82,7 +82,7 @@ namespace GARTARO.Data.CS.Debtor.Forms
         private readonly DateTime _maxSupportDate;
         private readonly List<AccountDS.AccountRow> _accountRows = new List<AccountDS.AccountRow>();
         private readonly IDebtorAccountBridge _debtorAccountBridge;
-        private readonly Client _rbnkClient = new Client(Settings.Instance.RbnkLink);
+        private readonly Client _rbnkClient = new Client(OBVEVO.Common.Settings.Instance.RbnkLink);
         private readonly DeptorAccountDS _deptorAccountDS;
         private readonly Guid _debtorID = Guid.Empty;
         private readonly Guid _userID = Guid.Empty;
@@ -357,7 +357,7 @@ namespace GARTARO.Data.CS.Debtor.Forms
             // TryCheckAccountDataDuplication. The log entry is written only after that.
             DeptorAccountBO.UpdateAll(_deptorAccountDS);
             
-            ActionType actionType = oldDeptorAccountRow == null ? ActionType.Added : ActionType.Modified;
+            ActionType actionType = oldDeptorAccountRow == null ? ActionType.CreateRecord : ActionType.EditRecord;
             ActionLogController.TrySaveDebtorBankAccountInfoInDB(
                 _settingAccProcID,
                 _userID,
@@ -371,7 +371,7 @@ namespace GARTARO.Data.CS.Debtor.Forms
         /// <summary>
         /// Blocks moving an account away from purpose 2 or 3 when the matching accounting group
         /// already has transactions and no other account of the old purpose remains. Purpose 2 maps
-        /// to SecurityDeposits and 3 to ExtrajudicialBankruptcyDeposit. Reached only when editing,
+        /// to the Makings group and 3 to the Mortgage group. Reached only when editing,
         /// so DebtorBankAccountId is set. long.Parse throws if the stored purpose is empty or
         /// non-numeric.
         /// </summary>
@@ -380,9 +380,9 @@ namespace GARTARO.Data.CS.Debtor.Forms
             var purpose = long.Parse(this.DebtorBankAccount.BankAccountPurpose);
             if (purpose == 2 || purpose == 3)
             {
-                var filterGroup = AccountingGroupsEnum.SecurityDeposits;
+                var filterGroup = AccountingGroupsEnum.Makings;
                 if (purpose == 3)
-                    filterGroup = AccountingGroupsEnum.ExtrajudicialBankruptcyDeposit;
+                    filterGroup = AccountingGroupsEnum.Mortgage;
 
                 // Only the first account of the group in _accountRows is checked. Those rows are
                 // loaded once in the constructor.
@@ -447,25 +447,25 @@ namespace GARTARO.Data.CS.Debtor.Forms
                         {
                             case DBCommon.AccountTypeEnum.Earnest:
                                 {
-                                    _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountsSelectMakings);
+                                    _debtorAccountBridge.SendDatamartStatistics(Interop.Datamart.DMStatisticSections.sa_SpecialAccountsSelectMakings);
                                 }
                                 break;
                             case DBCommon.AccountTypeEnum.Pledge:
                                 {
-                                    _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountsSelectMortgage);
+                                    _debtorAccountBridge.SendDatamartStatistics(Interop.Datamart.DMStatisticSections.sa_SpecialAccountsSelectMortgage);
                                     var mortgageDebtorAccount = this._deptorAccountDS.DeptorAccount.Where(d => d.account_type == 3);
                                     int mortgageSelectedCount = mortgageDebtorAccount.Count();
                                     // Sent only for an additional mortgage account, using the same
                                     // first-account test as SendGoogleAnalitics.
                                     if (!((!_isLookup && mortgageSelectedCount == 0) || (_isLookup && mortgageSelectedCount == 1)))
                                     {
-                                        _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.psSpecialAccountOnNotice);
+                                        _debtorAccountBridge.SendDatamartStatistics(Interop.Datamart.DMStatisticSections.psSpecialAccountOnNotice);
                                     }
                                 }
                                 break;
                             case DBCommon.AccountTypeEnum.ConfiscatedBuilding:
                                 {
-                                    _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountSelectedConfiscatedBuilding);
+                                    _debtorAccountBridge.SendDatamartStatistics(Interop.Datamart.DMStatisticSections.sa_SpecialAccountSelectedConfiscatedBuilding);
                                 }
                                 break;
                             case DBCommon.AccountTypeEnum.RewardAU:
@@ -474,7 +474,7 @@ namespace GARTARO.Data.CS.Debtor.Forms
                                     // with this INN.
                                     if (this.DebtorBankAccount.Inn == "4401116480")
                                     {
-                                        _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountSelectedRewardAU);
+                                        _debtorAccountBridge.SendDatamartStatistics(Interop.Datamart.DMStatisticSections.sa_SpecialAccountSelectedRewardAU);
                                     }
                                     break;
                                 }
@@ -482,7 +482,7 @@ namespace GARTARO.Data.CS.Debtor.Forms
                                 {
                                     if (this.DebtorBankAccount.Inn == "4401116480")
                                     {
-                                        _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountSelectedClaimsRepayment);
+                                        _debtorAccountBridge.SendDatamartStatistics(Interop.Datamart.DMStatisticSections.sa_SpecialAccountSelectedClaimsRepayment);
                                     }
                                 }
                                 break;
@@ -519,8 +519,8 @@ namespace GARTARO.Data.CS.Debtor.Forms
             {
                 searchAvailable = false;
             }
-            var rbnkLink = Settings.Instance.RbnkLink;
-            var version = Settings.Instance.PRODUCT_VERSION_FULL;
+            var rbnkLink = OBVEVO.Common.Settings.Instance.RbnkLink;
+            var version = OBVEVO.Common.Settings.Instance.PRODUCT_VERSION_FULL;
             // %QUERY is left as a literal placeholder for the page to fill in. The limit of 10
             // matches MaxCount.
             var searchUrl = $"{rbnkLink}/api-ama.php?action=select.banks&query=%QUERY&options[limit]=10";
@@ -634,7 +634,7 @@ namespace GARTARO.Data.CS.Debtor.Forms
 
         public void OnSelectBlockedStatus()
         {
-            _debtorAccountBridge.SendDatamartStatistics(DMStatisticSections.sa_SpecialAccountSelectedFromBlockedByState);
+            _debtorAccountBridge.SendDatamartStatistics(Interop.Datamart.DMStatisticSections.sa_SpecialAccountSelectedFromBlockedByState);
         }
         #endregion
 
