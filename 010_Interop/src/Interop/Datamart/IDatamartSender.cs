@@ -631,6 +631,18 @@ namespace Interop.Datamart
         sa_SpecialAccountSelectedRewardAU,
         sa_SpecialAccountSelectedClaimsRepayment,
         psSpecialAccountOnNotice,
-        sa_SpecialAccountSelectedFromBlockedByState
+        sa_SpecialAccountSelectedFromBlockedByState,
+        // 032 GARTARO.Data.CS: the debtor accounts tab: accounts imported from the clipboard, accounts marked blocked (one, several with
+        // today's or an empty date), and the bank-request letters of its menu
+        ImportAccount,
+        NewDebtorCard_MassDebtorAccount_MarkBlocked,
+        NewDebtorCard_MassDebtorAccount_MarkBlockedCurrentDate,
+        NewDebtorCard_MassDebtorAccount_MarkBlockedNullDate,
+        ManagCreationLetterAccountRequetFirstTime,
+        ManagCreationLetterAccountRequetFinMainKnow,
+        ManagCreationLetterAccountRequestClosing,
+        ManagCreationLetterAccountRequestClosingUnkownFin,
+        ManagCreationLetterAccountRequestClosingUnkownFinFSO,
+        ManagCreationLetterAccountRequestUnkownBA
     }
 }

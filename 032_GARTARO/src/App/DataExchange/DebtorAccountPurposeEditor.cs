@@ -132,9 +132,9 @@ namespace App.DataExchange
             // account keeps that purpose.
             if (deptorAccountRow.account_type == 2 || deptorAccountRow.account_type == 3)
             {
-                AccountingGroupsEnum deptorId = AccountingGroupsEnum.Deposit;
+                AccountingGroupsEnum deptorId = AccountingGroupsEnum.Makings;
                 if (deptorAccountRow.account_type == 3)
-                    deptorId = AccountingGroupsEnum.CounterTrialSecurity;
+                    deptorId = AccountingGroupsEnum.Mortgage;
 
                 AccountDS.AccountRow accountRow = AccountBO.GetByGroupAndManprocId(ViewState.ManprocId, deptorId).Account.FirstOrDefault();
                 if (accountRow != null && AccountTransactionBO.CheckAccountTransactionsByAccountId(accountRow.account_id) && ViewState.DebtorAccountDS.DeptorAccount.Where(otherRow => otherRow.deptor_account_id != deptorAccountRow.deptor_account_id && otherRow.account_type == deptorAccountRow.account_type).ToList().Count == 0)

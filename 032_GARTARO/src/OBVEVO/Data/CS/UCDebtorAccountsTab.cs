@@ -24,7 +24,7 @@ using OBVEVO.Data.BO;
 using OBVEVO.WebForms.Browsers;
 using OBVEVO.WebForms.Helpers;
 using OBVEVO.WebForms.Interfaces.BrowsersExternal.Debtors;
-using static DBCommon;
+using static OBVEVO.Data.DBCommon;
 
 namespace OBVEVO.Data.CS
 {
@@ -477,7 +477,7 @@ namespace OBVEVO.Data.CS
                 debtorAccountIds = new List<Guid>();
             }
 
-            if (blockDebtorAccountCommand.Execute(debtorAccountIds))
+            if (blockDebtorAccountCommand.BlockAccounts(debtorAccountIds))
             {
                 return JsonConvert.SerializeObject(GetDebtorAccountViewModels(DebtorAccountDS));
             }
