@@ -622,6 +622,27 @@ namespace Interop.Datamart
         // 032 GARTARO.Data.CS: the EFRSB message form: its settings dialog, its preview, its additional-info text
         DMEfrsbAnswerDlg,
         DMEfrsbAnswerPreview,
-        DMEfrsbAnswerDlgAdditionalInfoTextBox
+        DMEfrsbAnswerDlgAdditionalInfoTextBox,
+        // 032 GARTARO.Data.CS: the debtor account form: the special account's purpose chosen (makings, mortgage, confiscated building,
+        // the manager's reward, claims repayment), a further mortgage account, an account chosen from those the state blocked
+        sa_SpecialAccountsSelectMakings,
+        sa_SpecialAccountsSelectMortgage,
+        sa_SpecialAccountSelectedConfiscatedBuilding,
+        sa_SpecialAccountSelectedRewardAU,
+        sa_SpecialAccountSelectedClaimsRepayment,
+        psSpecialAccountOnNotice,
+        sa_SpecialAccountSelectedFromBlockedByState,
+        // 032 GARTARO.Data.CS: the debtor accounts tab: accounts imported from the clipboard, accounts marked blocked (one, several with
+        // today's or an empty date), and the bank-request letters of its menu
+        ImportAccount,
+        NewDebtorCard_MassDebtorAccount_MarkBlocked,
+        NewDebtorCard_MassDebtorAccount_MarkBlockedCurrentDate,
+        NewDebtorCard_MassDebtorAccount_MarkBlockedNullDate,
+        ManagCreationLetterAccountRequetFirstTime,
+        ManagCreationLetterAccountRequetFinMainKnow,
+        ManagCreationLetterAccountRequestClosing,
+        ManagCreationLetterAccountRequestClosingUnkownFin,
+        ManagCreationLetterAccountRequestClosingUnkownFinFSO,
+        ManagCreationLetterAccountRequestUnkownBA
     }
 }
