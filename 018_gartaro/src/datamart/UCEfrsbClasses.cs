@@ -80,14 +80,14 @@ namespace gartaro.datamart
 
         private void linkLabelClasses_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            using (FormChooseEfrsbClasses form = new FormChooseEfrsbClasses())
+            using (App.Clients.ItemsBrowserForm form = new App.Clients.ItemsBrowserForm())
             {
-                form.DataLoad(classes);
+                form.SetItems(classes);
                 DialogResult dlgResult = form.ShowDialog(this);
                 if (DialogResult.OK == dlgResult)
                 {
                     // The form writes straight into the working list, and only on OK.
-                    form.DataSave(classes);
+                    form.CopyItemsTo(classes);
                     RecreateText();
                 }
             }

@@ -26,8 +26,8 @@ namespace gartaro.datamart
 
             // The lists are filled once, in the constructor. DataLoad only selects from them, so a
             // value missing from a list leaves that combo unselected.
-            Категория_ОбъектаКМ_для_экспозиции.Fill(comboBoxCategory);
-            Стадия_экспозиции_ОбъектаКМ.Fill(comboBoxState);
+            Категория_ОбъектаКМ_для_экспозиции.FillComboBox(comboBoxCategory);
+            Стадия_экспозиции_ОбъектаКМ.FillComboBox(comboBoxState);
         }
 
         public void DataLoad(Данные_вкладки_экспозиция_объекта_КМ r)

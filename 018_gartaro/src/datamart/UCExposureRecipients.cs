@@ -47,7 +47,7 @@ namespace gartaro.datamart
 
         private void RecreateText()
         {
-            if (er.Empty())
+            if (er.HasNoRecipients())
             {
                 linkLabelRecipients.Text = normal_text;
             }
@@ -81,15 +81,15 @@ namespace gartaro.datamart
 
         private void linkLabelMounthAndTime_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            using (FormExposure form = new FormExposure())
+            using (App.Browser.ExposureSettingsForm form = new App.Browser.ExposureSettingsForm())
             {
-                form.Settings = Settings;
-                form.DataLoad(er);
+                form.settings = Settings;
+                form.LoadRecipients(er);
                 DialogResult dlgResult = form.ShowDialog(this);
                 if (DialogResult.OK == dlgResult)
                 {
                     // The dialog writes back only on OK. Cancel leaves the working copy unchanged.
-                    form.DataSave(er);
+                    form.SaveRecipients(er);
                     RecreateText();
                 }
             }

@@ -26,7 +26,7 @@ namespace App.Bridge
         {
             gartaro.datamart.Exposure_settings settings = form.settings;
             // This changes form.settings itself, not a copy.
-            settings.UpdateBackgroundColor(form);
+            settings.FixBackgroundColor(form);
             System.Web.Script.Serialization.JavaScriptSerializer serializer = new System.Web.Script.Serialization.
                 JavaScriptSerializer();
             return serializer.Serialize(settings);

@@ -60,15 +60,6 @@ namespace App.Bridge {
         ОбъектКМ_для_экспозиции FindObject(Процедура_над_должником procedure, string id);
     }
 
-    public interface IPropertyExporter {
-        /// <summary>
-        /// Two overloads, for IList and List; a List argument binds to the List overload, so both
-        /// must behave the same.
-        /// </summary>
-        void Export(IList<Efrsb_property_class> properties);
-        void Export(List<Efrsb_property_class> properties);
-    }
-
     /// <summary>
     /// Exposed to COM, so changing its members changes the COM-visible contract.
     /// </summary>
@@ -105,10 +96,6 @@ namespace App.Bridge {
         IEnumerable<IMainView> Items { get; set; }
 
         IEnumerable<IMainView> LoadItems();
-    }
-    public interface IExposureNotifier {
-        void Notify(ExposureRecipients recipients);
-        void NotifyBatch(ExposureRecipients recipients);
     }
 
     public interface IExposureDataSink {

@@ -27,7 +27,7 @@ namespace App.Bridge
 			System.Web.Script.Serialization.JavaScriptSerializer javaScriptSerializer = new System.Web.Script.Serialization.JavaScriptSerializer();
 			// The background colour is refreshed from the form just before serializing, so the
 			// page gets the current value.
-			form.settings.UpdateBackgroundColor(form);
+			form.settings.FixBackgroundColor(form);
 			return javaScriptSerializer.Serialize(form.settings);
 		}
 	}

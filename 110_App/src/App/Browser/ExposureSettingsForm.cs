@@ -40,7 +40,7 @@ namespace App.Browser
         {
             // The bridge is exposed to the page's script so that it can read the settings and
             // recipients.
-            WebBrowserHelper.NavigateLocal(webBrowser, StringTable.dTh(), new ExposureSettingsBridge(this));
+            gartaro.datamart.StaticHtmlControl.Start(webBrowser, StringTable.dTh(), new ExposureSettingsBridge(this));
         }
 
         /// <summary>
@@ -49,12 +49,12 @@ namespace App.Browser
         /// </summary>
         public void LoadRecipients(gartaro.datamart.ExposureRecipients source)
         {
-            gartaro.datamart.ExposureRecipients.CopyFrom(source, recipients);
+            gartaro.datamart.ExposureRecipients.CopyFromTo(source, recipients);
         }
 
         public void SaveRecipients(gartaro.datamart.ExposureRecipients target)
         {
-            gartaro.datamart.ExposureRecipients.CopyFrom(recipients, target);
+            gartaro.datamart.ExposureRecipients.CopyFromTo(recipients, target);
         }
 
         void IExposureNotifier.Notify(gartaro.datamart.ExposureRecipients source)

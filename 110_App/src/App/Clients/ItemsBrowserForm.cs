@@ -36,28 +36,28 @@ namespace App.Clients
 
 		private void ItemsBrowserForm_Load(object sender, EventArgs e)
 		{
-			WebBrowserHelper.NavigateLocal(webBrowser, StringTable.dTF(), new ScriptBridge2(this));
+			StaticHtmlControl.Start(webBrowser, StringTable.dTF(), new ScriptBridge2(this));
 		}
 
 		public void SetItems(IList<Efrsb_property_class> source)
 		{
-			// Each record goes through A(), so the form keeps its own list apart from the
+			// Each record goes through Clone(), so the form keeps its own list apart from the
 			// caller's.
 			items.Clear();
 			foreach (Efrsb_property_class item in source)
 			{
-				items.Add(item.A());
+				items.Add(item.Clone());
 			}
 		}
 
 		public void CopyItemsTo(List<Efrsb_property_class> target)
 		{
 			// The target's previous contents are discarded; it ends up holding exactly the form's
-			// records, again passed through A().
+			// records, again passed through Clone().
 			target.Clear();
 			foreach (Efrsb_property_class item in items)
 			{
-				target.Add(item.A());
+				target.Add(item.Clone());
 			}
 		}
 
