@@ -1,18 +1,19 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using OBVEVO.DataExchange;
 
 namespace OBVEVO.CaseBook
 {
     /// <summary>
-    /// Maps court-record document type names to CasebookDocType codes and back. All lookup tables
+    /// Maps court-record document type names to DataExchangeDocType codes and back. All lookup tables
     /// are built once in the static constructor.
     /// </summary>
     public static class CaseBookDocTypeExtension
     {
-        static Dictionary<CasebookDocType, string> CaseBookTypeNameDictionary = null;
+        static Dictionary<DataExchangeDocType, string> CaseBookTypeNameDictionary = null;
         static Dictionary<string, string> PreprocessingTypeNames = null;
-        static Dictionary<string, CasebookDocType> CaseBookTypesMapping = null;
+        static Dictionary<string, DataExchangeDocType> CaseBookTypesMapping = null;
 
         /// <summary>
         /// The order matters only in that all three tables must exist before GetTypeId or
@@ -27,22 +28,22 @@ namespace OBVEVO.CaseBook
 
         static void InitCaseBookTypeNameDictionary()
         {
-            CaseBookTypeNameDictionary = new Dictionary<CasebookDocType, string>();
+            CaseBookTypeNameDictionary = new Dictionary<DataExchangeDocType, string>();
             
             // Names must be unique, because GetTypeId returns the first key whose name matches
             // exactly and case-sensitively.
-            CaseBookTypeNameDictionary.Add(CasebookDocType.Unknown, "Неизвестный тип");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.CourtRuling, "Определение");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.JudgementAndOrder, "Решения и постановления");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.Statement, "Заявление");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.Events, "События");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.Motions, "Ходатайства");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.Complaints, "Жалоба");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.PlannedMeetings, "Планируемое заседание");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.ClaimStatement, "Исковое заявление");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.Review, "Отзыв");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.Letter, "Письмо");
-            CaseBookTypeNameDictionary.Add(CasebookDocType.OtherJuridicalDocuments, "Прочие судебные документы");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.Unknown, "Неизвестный тип");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.CourtRuling, "Определение");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.JudgementAndOrder, "Решения и постановления");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.Statement, "Заявление");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.Events, "События");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.Motions, "Ходатайства");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.Complaints, "Жалоба");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.PlannedMeetings, "Планируемое заседание");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.ClaimStatement, "Исковое заявление");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.Review, "Отзыв");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.Letter, "Письмо");
+            CaseBookTypeNameDictionary.Add(DataExchangeDocType.OtherJuridicalDocuments, "Прочие судебные документы");
         }
 
         static void InitPreprocessingTypeNames()
@@ -56,12 +57,12 @@ namespace OBVEVO.CaseBook
 
         static void InitCaseBookTypesMapping()
         {
-            CaseBookTypesMapping = new Dictionary<string, CasebookDocType>();
+            CaseBookTypesMapping = new Dictionary<string, DataExchangeDocType>();
 
             // Keys are regular expressions matched case-insensitively anywhere in the name.
             // Dictionary enumeration order decides which pattern wins if both match.
-            CaseBookTypesMapping.Add(@"решен(.*?)резолют(.*?)часть", CasebookDocType.JudgementAndOrderResolute);
-            CaseBookTypesMapping.Add(@"опред(.*?)резолют(.*?)часть", CasebookDocType.CourtRulingResoulte);
+            CaseBookTypesMapping.Add(@"решен(.*?)резолют(.*?)часть", DataExchangeDocType.JudgementAndOrderResolute);
+            CaseBookTypesMapping.Add(@"опред(.*?)резолют(.*?)часть", DataExchangeDocType.CourtRulingResoulte);
         }
 
         static string TrimSecondPartInBrackets(string name)
@@ -77,7 +78,7 @@ namespace OBVEVO.CaseBook
             return name;
         }
 
-        static CasebookDocType HandleCombinedData(string name)
+        static DataExchangeDocType HandleCombinedData(string name)
         {
             foreach (var item in CaseBookTypesMapping)
             {
@@ -90,7 +91,7 @@ namespace OBVEVO.CaseBook
                     return item.Value;
                 }
             }
-            return CasebookDocType.Unknown;
+            return DataExchangeDocType.Unknown;
         }
 
         /// <summary>
@@ -124,9 +125,9 @@ namespace OBVEVO.CaseBook
         {
             // Returns null for ids that have no name, including the pattern-only types added in
             // InitCaseBookTypesMapping.
-            if (CaseBookTypeNameDictionary.ContainsKey((CasebookDocType)id))
+            if (CaseBookTypeNameDictionary.ContainsKey((DataExchangeDocType)id))
             {
-                return CaseBookTypeNameDictionary[(CasebookDocType)id];
+                return CaseBookTypeNameDictionary[(DataExchangeDocType)id];
             }
             else
                 return null;
