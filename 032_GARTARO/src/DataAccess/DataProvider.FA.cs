@@ -3,7 +3,7 @@ using GARTARO.Data.CS.FA.Controllers;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Data.BO.FA;
-using OBVEVO.Data.ManagerProcedureDS;
+using static OBVEVO.Data.ManagerProcedureDS;
 using System;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using OBVEVO.Domain;

@@ -2,7 +2,7 @@ using GARTARO.Data.CS.ManagerProcedure.Report.Helpers;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using Newtonsoft.Json;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.ManagerProcedureTeamDS;
+using static OBVEVO.Data.ManagerProcedureTeamDS;
 using OBVEVO.Domain.Procedures;
 using System;
 using System.Collections.Generic;

@@ -6,8 +6,7 @@ using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.InternalDS;
-using OBVEVO.Domain.Abstract;
+using static OBVEVO.Data.InternalDS;
 
 namespace App.Procedures
 {

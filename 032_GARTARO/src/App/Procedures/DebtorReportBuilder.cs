@@ -10,17 +10,12 @@ using OBVEVO.Domain.Declension;
 
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using GARTARO.Data.CS.ManagerProcedure.Report.Helpers;
-using OBVEVO.Common.HelperClasses;
 using GARTARO.NameDeclension.Core;
 using System.Web.Script.Serialization;
 using OBVEVO.Domain.PersonalProperty;
-using AMA.Reports.CS.Specific.PersonalProperty;
 using GARTARO.PersonalProperty.Core;
-using GARTARO.Data.CS.ManagerProcedure.Report.Reports.ProcedureReport;
 using GARTARO.Common.CS;
 using OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization;
-using AMA.Reports.CS;
-using OBVEVO.Data.CommonDS;
 using GARTARO.Data.CS.ImportBankStatement.Model;
 
 namespace App.Procedures

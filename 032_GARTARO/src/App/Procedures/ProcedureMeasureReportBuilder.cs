@@ -2,7 +2,7 @@ using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using GARTARO.NameDeclension.Core.MorpherDeclension;
 using OBVEVO.Common;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.ManagerProcedureDS;
+using static OBVEVO.Data.ManagerProcedureDS;
 using OBVEVO.Domain.Declension;
 using System;
 using System.Collections.Generic;
