@@ -66,14 +66,14 @@ namespace AccountActions
                 {
                     // A claim with Status 1 and nothing cancelled is left out. With Status 1, the
                     // claim amount shown is the cancelled amount.
-                    if (itemClaim.Status != 1 || itemClaim.Cancel != 0)
+                    if (itemClaim.Status != BaseRegistryTotalItem.StatusType.Partly || itemClaim.Cancel != 0)
                     {
                         var requirement = new Требование();
 
                         requirement.Номер_очереди = moveSortCore.Number;
                         requirement.Часть_очереди = moveSortCore.Include;
                         requirement.Наименование_кредитора = itemClaim.Name;
-                        requirement.Сумма_требования = itemClaim.Status == 1 ? itemClaim.Cancel : itemClaim.Sum;
+                        requirement.Сумма_требования = itemClaim.Status == BaseRegistryTotalItem.StatusType.Partly ? itemClaim.Cancel : itemClaim.Sum;
                         requirement.Сумма_погашения = itemClaim.Cancel;
                         requirement.Плановая_дата_погашения = string.Empty;
                         requirement.Фактическая_дата_погашения = string.Empty;

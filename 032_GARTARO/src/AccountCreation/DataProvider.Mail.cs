@@ -218,7 +218,7 @@ namespace AccountCreation
                 {
                     if(mailOut.Istype_requestNull())
                     {
-                        sender = OBVEVO.Common.StringUtils.GetTextToPadezh(item.sender, OBVEVO.Domain.Declension.Padezh.Именительный);
+                        sender = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(item.sender, OBVEVO.Domain.Declension.Padezh.Nominative);
                     }
                     else if (mailOut.type_request == 13.ToString())
                     {
@@ -230,12 +230,12 @@ namespace AccountCreation
                         string Director = eColumn.DirectorFirstName;
                         if (!String.IsNullOrEmpty(Director))
                         {
-                            sender += ", " + GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(Director, OBVEVO.Domain.Declension.Padezh.Именительный, false);
+                            sender += ", " + GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(Director, OBVEVO.Domain.Declension.Padezh.Nominative, false);
                         }
                     }
                     else
                     {
-                        sender = OBVEVO.Common.StringUtils.GetTextToPadezh(item.sender, OBVEVO.Domain.Declension.Padezh.Именительный);
+                        sender = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(item.sender, OBVEVO.Domain.Declension.Padezh.Nominative);
                     }
                     if (item.Isreceipt_dateNull())
                     {

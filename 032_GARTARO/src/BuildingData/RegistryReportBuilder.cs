@@ -154,7 +154,7 @@ namespace BuildingData
                 //для этой процедуры правильно брать на дату собрания которое признанно первым
                 case DBCommon.ManagerProcedureType.CompetitiveProceedingsNew:
                 case DBCommon.ManagerProcedureType.DebtRestructuring:
-                    var assemblyTable = AssemblyBO.GetFirstDoneOrIncompleteAssembly(manProcRow.manproc_id, AssemblyType.Main);
+                    var assemblyTable = AssemblyBO.GetFirstDoneOrIncompleteAssembly(manProcRow.manproc_id, AssemblyType.Creditors);
                     if (assemblyTable.Assembly.Count > 0)
                     {
                         date = assemblyTable.Assembly[0].assembly_date;
@@ -180,7 +180,7 @@ namespace BuildingData
         private static decimal ПолучитьОбщуюСуммуТребований(ManagerProcedureDS.ManagerProcedureRow manProcRow)
         {
             decimal commonSum = -1;
-            var assemblyTable = AssemblyBO.GetFirstDoneOrIncompleteAssembly(manProcRow.manproc_id, AssemblyType.Main);
+            var assemblyTable = AssemblyBO.GetFirstDoneOrIncompleteAssembly(manProcRow.manproc_id, AssemblyType.Creditors);
             if (assemblyTable.Assembly.Count > 0)
             {
                 var row = assemblyTable.Assembly[0];//для первой;

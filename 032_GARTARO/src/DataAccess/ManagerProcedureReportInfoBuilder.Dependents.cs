@@ -33,7 +33,7 @@ namespace DataAccess
 
                 foreach (var familyItem in familyItems)
                 {
-                    var lspim = familyItem.LivingWageType != LivingWageTypes.NoLivingWage;
+                    var lspim = familyItem.LivingWageType != LivingWageTypes.NoPay;
                     var reasonLspim = "";
                     // A reason is given only when the minimum is not paid and the stored reason is
                     // not blank.

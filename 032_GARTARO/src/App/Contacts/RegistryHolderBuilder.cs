@@ -39,10 +39,10 @@ namespace App.Contacts
                 var declension = ManagerDeclension.GetNameDeclension(manager);
                 // The manager type text and full name are put in the prepositional case; for
                 // is_iomanager only the name is used.
-                FIO = $"{StringUtils.GetTextToPadezh(DBCommon.GetManagerTypeText(manProcRow.procedure_id).ToLower(), Padezh.Predl)} {declension.GetFullName(Padezh.Predl)}.";
+                FIO = $"{DeclensionUtils.GetTextToPadezh(DBCommon.GetManagerTypeText(manProcRow.procedure_id).ToLower(), Padezh.PrepositionalNoPreposition)} {declension.GetFullName(Padezh.PrepositionalNoPreposition)}.";
                 if (manProcRow.is_iomanager)
                 {
-                    FIO = declension.GetFullName(Padezh.Predl);
+                    FIO = declension.GetFullName(Padezh.PrepositionalNoPreposition);
                 }
 
                 // default_post_address picks which stored address to use: 0 and 1 are assembled
@@ -50,10 +50,10 @@ namespace App.Contacts
                 switch (manager.default_post_address)
                 {
                     case 0:
-                        Address = StringUtils.Address(manager.a_index, manager.a_region, manager.a_city, manager.a_address, AddressForm.Single);
+                        Address = StringUtils.Address(manager.a_index, manager.a_region, manager.a_city, manager.a_address, AddressForm.Full);
                         break;
                     case 1:
-                        Address = StringUtils.Address(manager.h_index, manager.h_region, manager.h_city, manager.h_address, AddressForm.Single);
+                        Address = StringUtils.Address(manager.h_index, manager.h_region, manager.h_city, manager.h_address, AddressForm.Full);
                         break;
                     case 2:
                         Address = manager.c_address;
@@ -73,10 +73,10 @@ namespace App.Contacts
                 // other contacts keep the full name followed by a period.
                 if (ownerRow.type_id == DBCommon.GetGuid(ContactType.Person))
                 {
-                    FIO = GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(FIO, Padezh.Predl, !ownerRow.sex);
+                    FIO = GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(FIO, Padezh.PrepositionalNoPreposition, !ownerRow.sex);
                 }
 
-                Address = StringUtils.Address(ownerRow.post_index, ownerRow.region1, ownerRow.city, ownerRow.a_address, AddressForm.Single);
+                Address = StringUtils.Address(ownerRow.post_index, ownerRow.region1, ownerRow.city, ownerRow.a_address, AddressForm.Full);
 
                 //доп инфо
                 if (!manProcRow.Isowner_infoNull())

@@ -44,7 +44,7 @@ namespace App.DataExchange
                     name = (!row.IslastnameNull() ? row.lastname : string.Empty);
                 }
 
-                result.Add(value: new Специалист
+                result.Add(new Специалист
                 {
                     Тип = row.is_organization ? "Организация" : "Специалист",
                     Аккредитация = !row.IsaccreditationNull() ? row.accreditation : string.Empty,

@@ -113,7 +113,7 @@ namespace App.DebtorContacts
                         ОбъектОставленЗаЗалоговымКредитором = item.owned_by_mortgagee,
                         Основание = item.Isowned_by_reasonNull() ? string.Empty : item.owned_by_reason,
                         НаименованиеКредитора = creditorName,
-                        Цена = item.Isowned_by_priceNull() || item.owned_by_price == 0 ? string.Empty : Получить(item.owned_by_price, isThousands) 
+                        Цена = item.Isowned_by_priceNull() || item.owned_by_price == 0 ? string.Empty : Получить((double)item.owned_by_price, isThousands) 
                     };
                     itemsSolds.Проданные_объекты_КМ.Add(new СведенияОПродажеОбъектаКМ
                     {
@@ -126,7 +126,7 @@ namespace App.DebtorContacts
                     });
                     // Added even when the price is 0, which shows as an empty string; this adds
                     // nothing. owned_by_price is read without a null check.
-                    общаяСуммаПродажи += item.owned_by_price;
+                    общаяСуммаПродажи += (double)item.owned_by_price;
                 }
             }
 
@@ -215,7 +215,7 @@ namespace App.DebtorContacts
                         ОбъектОставленЗаЗалоговымКредитором = item.owned_by_mortgagee,
                         Основание = item.Isowned_by_reasonNull() ? string.Empty : item.owned_by_reason,
                         НаименованиеКредитора = creditorName,
-                        Цена = item.Isowned_by_priceNull() || item.owned_by_price == 0 ? string.Empty : Получить(item.owned_by_price, isThousands) 
+                        Цена = item.Isowned_by_priceNull() || item.owned_by_price == 0 ? string.Empty : Получить((double)item.owned_by_price, isThousands) 
                     };
                     itemsSolds.Проданные_объекты_КМ.Add(new СведенияОПродажеОбъектаКМ
                     {
@@ -225,7 +225,7 @@ namespace App.DebtorContacts
                         Сумма = string.Empty,
                         СведенияОбОставлении = ostavlenieInfo
                     });
-                    общаяСуммаПродажи += item.owned_by_price;
+                    общаяСуммаПродажи += (double)item.owned_by_price;
                 }
             }
 

@@ -15,7 +15,7 @@ namespace App.Procedures
         public static Поступление[] GetReceipts(Guid manprocId, DateTime? dateEnd = null)
         {
             var result = new List<Поступление>();
-            AccountDS accountDS = AccountBO.GetByGroupAndManprocId(manprocId, GARTARO.Domain.AccountingGroupsEnum.Основной);
+            AccountDS accountDS = AccountBO.GetByGroupAndManprocId(manprocId, GARTARO.Domain.AccountingGroupsEnum.DebtorsFounds);
             if (accountDS.Account.Count > 0)
             {
                 // Only confirmed incoming transfers to the first "main" account are listed, in

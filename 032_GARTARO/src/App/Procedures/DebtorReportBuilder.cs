@@ -53,7 +53,7 @@ namespace App.Procedures
             if (is_ip)
             {
                 var declension = DebtorDeclension.GetNameDeclension(row, null, null);
-                result.НаименованиеРод = DeclensionUtils.GetFullName(declension, Padezh.Roditelny);
+                result.НаименованиеРод = DeclensionUtils.GetFullName(declension, Padezh.Genitive);
                 result.Юридический_адрес = GetResidenceAddress(row);
                 string previousFio = GetPreviousFioFormulation(row);
                 if (!string.IsNullOrEmpty(previousFio))

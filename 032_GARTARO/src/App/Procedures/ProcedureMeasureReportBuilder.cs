@@ -91,7 +91,7 @@ namespace App.Procedures
                 // details, any other code or none declines the sender name to the genitive case.
                 if (mailOut.Istype_requestNull())
                 {
-                    senderPadezh = StringUtils.GetTextToPadezh(mailIn.sender, Padezh.rodPadezh);
+                    senderPadezh = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(mailIn.sender, Padezh.Genitive);
                 }
                 else if (mailOut.type_request == "13")
                 {
@@ -104,12 +104,12 @@ namespace App.Procedures
                     if (!string.IsNullOrEmpty(directorName))
                     {
                         // The director name is appended only when present.
-                        senderPadezh = senderPadezh + ", " + ExclusionWordsName.GetFIOToPadezh(directorName, Padezh.rodPadezh, false);
+                        senderPadezh = senderPadezh + ", " + ExclusionWordsName.GetFIOToPadezh(directorName, Padezh.Genitive, false);
                     }
                 }
                 else
                 {
-                    senderPadezh = StringUtils.GetTextToPadezh(mailIn.sender, Padezh.rodPadezh);
+                    senderPadezh = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(mailIn.sender, Padezh.Genitive);
                 }
 
                 // Without a receipt date the reply's own report text is used, or a generic phrase
