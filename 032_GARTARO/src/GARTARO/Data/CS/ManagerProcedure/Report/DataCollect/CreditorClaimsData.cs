@@ -80,11 +80,11 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 manProcRow.deptor_id);
 
             g.InitAdvancedQueue(
-                Settings.Instance.AdvancedQueue1,
-                Settings.Instance.AdvancedQueue2,
-                Settings.Instance.AdvancedQueue3,
-                Settings.Instance.AdvancedQueue4);
-            g.RegistryOff = Settings.Instance.ARegistryOff;
+                OBVEVO.Common.Settings.Instance.AdvancedQueue1,
+                OBVEVO.Common.Settings.Instance.AdvancedQueue2,
+                OBVEVO.Common.Settings.Instance.AdvancedQueue3,
+                OBVEVO.Common.Settings.Instance.AdvancedQueue4);
+            g.RegistryOff = OBVEVO.Common.Settings.Instance.ARegistryOff;
 
             // All transactions of the procedure are loaded once and reused to filter the payment
             // history of every queue.
@@ -171,7 +171,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             {
                 if (moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Three
                     || moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Ten
-                    || moveSortCore.Number == (char)Settings.Queue.CreditorPrioritySchedule)
+                    || moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.CreditorPrioritySchedule)
                 {
                     var claims = _getCreditorClaimsByQueue(g, h, moveSortCore.Number, moveSortCore.Include, i);
                     double sum = 0.0, cancel = 0.0;
@@ -198,12 +198,12 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             }
             // The queue Four item totals its four parts, FourFirst to FourFour, each fetched on
             // its own with the item's Include.
-            if (moveSortCore.Number == (char)Settings.Queue.Four)
+            if (moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Four)
             {
-                var regcliams = _getCreditorClaimsByQueue(g, h, (byte)Settings.Queue.FourFirst, moveSortCore.Include, i);
-                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)Settings.Queue.FourSecond, moveSortCore.Include, i));
-                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)Settings.Queue.FourThird, moveSortCore.Include, i));
-                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)Settings.Queue.FourFour, moveSortCore.Include, i));
+                var regcliams = _getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourFirst, moveSortCore.Include, i);
+                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourSecond, moveSortCore.Include, i));
+                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourThird, moveSortCore.Include, i));
+                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourFour, moveSortCore.Include, i));
 
                 double sum = 0.0, cancel = 0.0;
                 foreach (var item in regcliams)

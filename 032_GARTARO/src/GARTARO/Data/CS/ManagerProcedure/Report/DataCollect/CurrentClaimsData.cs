@@ -46,7 +46,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             // The setting picks between merging claims with the same queue, basis, source and
             // creditor into one row (GetData4SeniorListNew) and listing each claim on its own row
             // (GetData4SeniorList).
-            if (Settings.Instance.AGroupCreditorCurClaim)
+            if (OBVEVO.Common.Settings.Instance.AGroupCreditorCurClaim)
             {
                 GetData4SeniorListNew(buff, manProcRow, procId, ref rows, ref sumClaims, ref retrieved);
             }
@@ -104,7 +104,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                                                                                         ref decimal paidSum,
                                                                                         DateTime dateReport)
         {
-            if (Settings.Instance.AGroupAward)
+            if (OBVEVO.Common.Settings.Instance.AGroupAward)
             {
                 // The patterns accept both the genitive ("-го") and dative ("-му") endings and
                 // match case-insensitively. The trailing ".*" lets extra wording follow the
@@ -478,13 +478,13 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             long num = 1L;
             foreach (var datedClaim in claims.Where(j => j._queue == queue && !j.Isclaim_dateNull()).OrderBy(j => j.claim_date))
             {
-                datedClaim.number_line = num;
+                datedClaim.number_line = (int)num;
                 num += 1L;
             }
 
             foreach (var undatedClaim in claims.Where(j => j._queue == queue && j.Isclaim_dateNull()).OrderBy(j => j.number_line))
             {
-                undatedClaim.number_line = num;
+                undatedClaim.number_line = (int)num;
                 num += 1L;
             }
         }
