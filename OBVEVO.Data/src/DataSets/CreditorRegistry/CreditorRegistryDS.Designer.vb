@@ -325,6 +325,8 @@ Partial Public Class CreditorRegistryDS
         
         Private columnsave_changed_date As System.Data.DataColumn
         
+        Private column_inn As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "CreditorRegistry"
@@ -570,6 +572,12 @@ Partial Public Class CreditorRegistryDS
             End Get
         End Property
         
+        Public ReadOnly Property _innColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_inn
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As CreditorRegistryRow
             Get
                 Return CType(Me.Rows(index),CreditorRegistryRow)
@@ -679,6 +687,7 @@ Partial Public Class CreditorRegistryDS
             Me.columnrequisites = Me.Columns("requisites")
             Me.columnroot_id = Me.Columns("root_id")
             Me.columnsave_changed_date = Me.Columns("save_changed_date")
+            Me.column_inn = Me.Columns("_inn")
         End Sub
         
         Private Sub InitClass()
@@ -752,6 +761,8 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.columnroot_id)
             Me.columnsave_changed_date = New System.Data.DataColumn("save_changed_date", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsave_changed_date)
+            Me.column_inn = New System.Data.DataColumn("_inn", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_inn)
             Me.Constraints.Add(New System.Data.UniqueConstraint("CreditorRegistry_PK", New System.Data.DataColumn() {Me.columnregistry_id}, true))
             Me.columnregistry_id.AllowDBNull = false
             Me.columnregistry_id.Unique = true
@@ -1251,6 +1262,19 @@ Partial Public Class CreditorRegistryDS
             End Set
         End Property
         
+        Public Property _inn() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorRegistry._innColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorRegistry._innColumn) = value
+            End Set
+        End Property
+        
         Public Property save_changed_date() As Date
             Get
                 Try 
@@ -1526,6 +1550,14 @@ Partial Public Class CreditorRegistryDS
         
         Public Sub Setroot_idNull()
             Me(Me.tableCreditorRegistry.root_idColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Is_innNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorRegistry._innColumn)
+        End Function
+        
+        Public Sub Set_innNull()
+            Me(Me.tableCreditorRegistry._innColumn) = System.Convert.DBNull
         End Sub
         
         Public Function Issave_changed_dateNull() As Boolean

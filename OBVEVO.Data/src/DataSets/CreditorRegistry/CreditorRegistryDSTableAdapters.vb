@@ -19,7 +19,7 @@ Namespace CreditorRegistryDSTableAdapters
         Inherits TableAdapterBase
 
         Private Shared ReadOnly SelectText As String =
-            "SELECT CR.*, " & ContactName("C") & " AS _name, B.name AS _building_name " &
+            "SELECT CR.*, " & ContactName("C") & " AS _name, B.name AS _building_name, C.inn AS _inn " &
             "FROM (CreditorRegistry AS CR LEFT JOIN Contact AS C ON C.contact_id = CR.contact_id) " &
             "LEFT JOIN Building AS B ON B.building_id = CR.building_id"
 
