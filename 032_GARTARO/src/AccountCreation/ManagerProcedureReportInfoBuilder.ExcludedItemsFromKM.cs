@@ -46,13 +46,13 @@ namespace AccountCreation
 
 
                         //ТС
-                        if (row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.VehiclePersonalProperty)
-                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.VehicleFromDebitorPersonalProperty)
-                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.NameSpecialTechnicPersonalProperty)
-                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.SpecialTechnicFromDebitorPersonalProperty)
-                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.AgreculturalMachinePersonalProperty)
-                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.VehicleModernPersonalProperty)
-                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.TrailerPersonalProperty))
+                        if (row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Вода_надводная)
+                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Вода_подводная)
+                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Самоходные_машины_и_прицепы_к_ним_Прочее)
+                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Спецтехника)
+                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Транспорт_легковой)
+                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Транспорт_спец)
+                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Транспорт_грузовой))
                         {
                             if (!row.Ismade_yearNull())
                             {
@@ -65,10 +65,10 @@ namespace AccountCreation
 
                         }
                         //НЕДВИЖИМОЕ
-                        else if (row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Area)
-                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Building)
-                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.HouseAndApartment)
-                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Construction))
+                        else if (row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Земельный_участок)
+                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Здание_сооружение)
+                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Жилое)
+                            || row.group_id == DBCommon.GetGuid(DBCommon.SystemItemGroups.Помещение))
                         {
                             if (!row.IsjsonNull())
                             {
