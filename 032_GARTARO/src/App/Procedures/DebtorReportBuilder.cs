@@ -43,7 +43,7 @@ namespace App.Procedures
                 Сокращенное_наименование = row.name,
                 Наименование_без_предыдущего_ФИО = row.fullname,
                 ИНН = row.IsinnNull() ? null : row.inn,
-                ОКВЭД = row.IsokvedNull() ? null : row.okved,
+                ОКВЭД = row.IsokvedNull() ? null : Convert.ToString(row.okved),
                 Категория = row.IscategoryNull() ? null : row.category,
                 СНИЛС = row.IssnilsNull() ? null : row.snils,
                 Дата_рождения = row.Isdate_birthNull() ? null : XMLModelDateHelper.GetDateString(row.date_birth),
@@ -147,7 +147,7 @@ namespace App.Procedures
                 var serializer = new JavaScriptSerializer();
                 List<DebtorFIO> previousFIOs = serializer.Deserialize<List<DebtorFIO>>(debtorRow.previous_fio_list);
 
-                result = Deptor.PreviousFIOFormulation.GetFullFormulation(dbtFIO, previousFIOs, false);
+                result = OBVEVO.Data.BO.Deptor.PreviousFIOFormulation.GetFullFormulation(dbtFIO, previousFIOs, false);
             }
             return result;
         }
@@ -228,7 +228,7 @@ namespace App.Procedures
 
                 // Only InputData items bound to a real debtor account are kept. They feed the
                 // balance fallback, which matches them by DebtorAccountId.
-                if (accountItem.AccountItemSubGroup == AccountItemSubGroup.InputData &&
+                if (accountItem.AccountItemSubGroup == (int)AccountItem.CashSubGroup.CashInaccount &&
                    accountItem.DebtorAccountId != Guid.Empty)
                     accountItems.Add(accountItem);
             }
@@ -305,15 +305,15 @@ namespace App.Procedures
             string accountName = string.Empty;
             // is_active forces the "Основной" ledger name even when account_type says otherwise.
             // Its transactions are then added to this row's balance.
-            if ((!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)AccountTypeEnum.Main) || deptorAccount.is_active)
+            if ((!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)DBCommon.AccountTypeEnum.Main) || deptorAccount.is_active)
             {
                 accountName = "Основной";
             }
-            else if (!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)AccountTypeEnum.Earnest)
+            else if (!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)DBCommon.AccountTypeEnum.Earnest)
             {
                 accountName = "Задатки";
             }
-            else if (!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)AccountTypeEnum.Pledge)
+            else if (!deptorAccount.Isaccount_typeNull() && (int)deptorAccount.account_type == (int)DBCommon.AccountTypeEnum.Pledge)
             {
                 accountName = "Залоговый";
             }
@@ -337,8 +337,8 @@ namespace App.Procedures
                         // For a Mortgage account, a transaction tied to a different debtor account
                         // is skipped. Other account types take every transaction of the matched
                         // ledger account.
-                        if (deptorAccount.Isaccount_typeNull() || deptorAccount.account_type != (int)AccountTypeEnum.Pledge || transaction.Isdeptor_account_idNull() || deptorAccount.deptor_account_id == transaction.deptor_account_id)
-                            balance += transaction.amount;
+                        if (deptorAccount.Isaccount_typeNull() || deptorAccount.account_type != (int)DBCommon.AccountTypeEnum.Pledge || transaction.Isdeptor_account_idNull() || deptorAccount.deptor_account_id == transaction.deptor_account_id)
+                            balance += (double)transaction.amount;
                     }
                 }
             }
@@ -364,7 +364,7 @@ namespace App.Procedures
             accountState = string.Empty;
             // A null type is treated as Regular. Regular accounts get only the action text here;
             // their state comes from the close/block checks below.
-            if (accountRow.Isaccount_typeNull() || accountRow.account_type == (int)AccountTypeEnum.Undefined)
+            if (accountRow.Isaccount_typeNull() || accountRow.account_type == (int)DBCommon.AccountTypeEnum.Undefined)
             {
                 if (accountRow.is_blocked)
                 {
@@ -377,16 +377,16 @@ namespace App.Procedures
             }
             else
             {
-                switch ((AccountTypeEnum)accountRow.account_type)
+                switch ((DBCommon.AccountTypeEnum)accountRow.account_type)
                 {
-                    case AccountTypeEnum.Main:
+                    case DBCommon.AccountTypeEnum.Main:
                         moveSortCore = "Направлено уведомление-запрос, информирующее, что счет выбран Основным.";
                         if (!accountRow.is_blocked && !accountRow.is_close)
                         {
                             accountState = "Счет выбран для использования в качестве Основного";
                         }
                         break;
-                    case AccountTypeEnum.Earnest:
+                    case DBCommon.AccountTypeEnum.Earnest:
                         if (accountRow.is_close)
                         {
                             moveSortCore = "Направлено уведомление-запрос о необходимости закрыть счет";
@@ -401,7 +401,7 @@ namespace App.Procedures
                             accountState = "Специальный счет, открытый для получения Задатков";
                         }
                         break;
-                    case AccountTypeEnum.Pledge:
+                    case DBCommon.AccountTypeEnum.Pledge:
                         if (accountRow.is_close)
                         {
                             moveSortCore = "Направлено уведомление-запрос о необходимости закрыть счет";
