@@ -1,4 +1,3 @@
-using GARTARO.Data.CS.ManagerProcedure.Report.Comparers;
 using GARTARO.Data.CS.ManagerProcedure.Report.Helpers;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models.Settings;
