@@ -186,7 +186,7 @@ Namespace BO
 
         ''' <summary>The documents attached to the manager's report (JSON).</summary>
         Public Shared Sub UpdateAttachedDocs(ByVal manProcId As Guid, ByVal attachedDocsJson As String, Optional ByVal transaction As IDbTransaction = Nothing)
-            Adapter(transaction).UpdateColumns(manProcId, "manager_report_settings", DBCommon.DBValue(attachedDocsJson))
+            Adapter(transaction).UpdateColumns(manProcId, "attached_report_docs", DBCommon.DBValue(attachedDocsJson))
         End Sub
 
         ''' <summary>The documents attached to the report of a citizen's procedure (JSON).</summary>

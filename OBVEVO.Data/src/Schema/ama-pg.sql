@@ -1942,3 +1942,5 @@ CREATE VIEW Creditor AS
     SELECT contact_id, concat_ws(' ', lastname, firstname, middlename)::varchar(255) AS name, shortname, inn, ogrn FROM Contact;
 -- The financial analysis conclusions of a procedure, one JSON text (032's FA Storage).
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS finanaliz_results text;
+-- mrd032: the list of documents attached to the manager's report (legal entities; JSON list written by its form, read by the report).
+ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS attached_report_docs text;

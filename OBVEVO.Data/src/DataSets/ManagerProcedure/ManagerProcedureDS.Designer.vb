@@ -337,6 +337,8 @@ Partial Public Class ManagerProcedureDS
         
         Private columnworker_assembly_id As System.Data.DataColumn
         
+        Private columnattached_report_docs As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "ManagerProcedure"
@@ -888,6 +890,12 @@ Partial Public Class ManagerProcedureDS
             End Get
         End Property
         
+        Public ReadOnly Property attached_report_docsColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnattached_report_docs
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As ManagerProcedureRow
             Get
                 Return CType(Me.Rows(index),ManagerProcedureRow)
@@ -1099,6 +1107,7 @@ Partial Public Class ManagerProcedureDS
             Me.columnverdict_def_id = Me.Columns("verdict_def_id")
             Me.columnverdict_id = Me.Columns("verdict_id")
             Me.columnworker_assembly_id = Me.Columns("worker_assembly_id")
+            Me.columnattached_report_docs = Me.Columns("attached_report_docs")
         End Sub
         
         Private Sub InitClass()
@@ -1274,6 +1283,8 @@ Partial Public Class ManagerProcedureDS
             Me.Columns.Add(Me.columnverdict_id)
             Me.columnworker_assembly_id = New System.Data.DataColumn("worker_assembly_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnworker_assembly_id)
+            Me.columnattached_report_docs = New System.Data.DataColumn("attached_report_docs", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnattached_report_docs)
             Me.Constraints.Add(New System.Data.UniqueConstraint("ManagerProcedure_PK", New System.Data.DataColumn() {Me.columnmanproc_id}, true))
             Me.columnmanproc_id.AllowDBNull = false
             Me.columnmanproc_id.Unique = true
@@ -2449,6 +2460,19 @@ Partial Public Class ManagerProcedureDS
             End Set
         End Property
         
+        Public Property attached_report_docs() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableManagerProcedure.attached_report_docsColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableManagerProcedure.attached_report_docsColumn) = value
+            End Set
+        End Property
+        
         Public Function Isaccounts_report_au_period_endNull() As Boolean
             Return Me.IsNull(Me.tableManagerProcedure.accounts_report_au_period_endColumn)
         End Function
@@ -3127,6 +3151,14 @@ Partial Public Class ManagerProcedureDS
         
         Public Sub Setworker_assembly_idNull()
             Me(Me.tableManagerProcedure.worker_assembly_idColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isattached_report_docsNull() As Boolean
+            Return Me.IsNull(Me.tableManagerProcedure.attached_report_docsColumn)
+        End Function
+        
+        Public Sub Setattached_report_docsNull()
+            Me(Me.tableManagerProcedure.attached_report_docsColumn) = System.Convert.DBNull
         End Sub
     End Class
     
