@@ -2,7 +2,7 @@ using Newtonsoft.Json;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.ManagerProcedureDS;
+using static OBVEVO.Data.ManagerProcedureDS;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models.Settings;
 
 namespace GARTARO.Data.CS.ManagerProcedure.Report.Helpers
@@ -31,11 +31,11 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Helpers
             {
                 ProcedureTypeName = ProcedureBO.GetProcedureName(manProcRow.procedure_id, null),
                 PrintReportDate = XMLModelDateHelper.GetDateString(System.DateTime.Now),
-                ExtendedForm = Settings.Instance.AdvancedVU,
+                ExtendedForm = OBVEVO.Common.Settings.Instance.AdvancedVU,
                 DebtorIndividual = isDebtorIndividualWithOGRN,
-                TypicalManagerReportFormRD = Settings.Instance.ATypicalManagerReportFormRD,
-                TypicalManagerReportFormRI = Settings.Instance.ATypicalManagerReportFormRI,
-                FontSettings = JsonConvert.SerializeObject(Settings.Instance.ReportPreviewFont)                 
+                TypicalManagerReportFormRD = OBVEVO.Common.Settings.Instance.ATypicalManagerReportFormRD,
+                TypicalManagerReportFormRI = OBVEVO.Common.Settings.Instance.ATypicalManagerReportFormRI,
+                FontSettings = JsonConvert.SerializeObject(OBVEVO.Common.Settings.Instance.ReportPreviewFont)                 
             };
 
             int kmObjectsCount = ItemListBO.GetKMItemListCount(manProcRow.manproc_id); // объекты КМ
@@ -43,7 +43,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Helpers
             // The section is shown if there are estate objects or confirmed claims. Either count
             // alone is enough.
             settings.KMObjectsExists = kmObjectsCount > 0 || proveedDebtNatureCount > 0;
-            settings.ShowQuotaClaims = Settings.Instance.ARegistryOff;
+            settings.ShowQuotaClaims = OBVEVO.Common.Settings.Instance.ARegistryOff;
 
             // Names are matched in lower case. A procedure name that matches no case leaves
             // OtherDataSettings unset, so its section flags stay at their defaults.
@@ -52,24 +52,24 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Helpers
                 case "наблюдение":
                     settings.OtherDataSettings = new Models.Settings.OtherDataN
                     {
-                        ShowActionReportSection = Settings.Instance.ManReportNShowActionReportSection, // Отчет о своих действиях
-                        ShowCompleteMeetingsSection = Settings.Instance.ManReportNShowCompleteMeetingsSection, // Решения собраний кредиторов
-                        ShowCurrentClaimsSection = Settings.Instance.ManReportNShowCurrentClaimsSection, // Текущие требования кредиторов
-                        ShowExpenseSection = Settings.Instance.ManReportNShowExpenseSection, // Информация о расходовании денежных средств
-                        ShowOtherDataSection = Settings.Instance.ManReportNShowOtherDataSection, // Иные сведения
-                        ShowSubsidiarySection = Settings.Instance.ManReportNShowSubsidiarySection, // Предполагаемые к привлечению по вознаграждению организации и лица
-                        ShowMailsSection = Settings.Instance.ManReportNShowMailsSection // Корреспонденция
+                        ShowActionReportSection = OBVEVO.Common.Settings.Instance.ManReportNShowActionReportSection, // Отчет о своих действиях
+                        ShowCompleteMeetingsSection = OBVEVO.Common.Settings.Instance.ManReportNShowCompleteMeetingsSection, // Решения собраний кредиторов
+                        ShowCurrentClaimsSection = OBVEVO.Common.Settings.Instance.ManReportNShowCurrentClaimsSection, // Текущие требования кредиторов
+                        ShowExpenseSection = OBVEVO.Common.Settings.Instance.ManReportNShowExpenseSection, // Информация о расходовании денежных средств
+                        ShowOtherDataSection = OBVEVO.Common.Settings.Instance.ManReportNShowOtherDataSection, // Иные сведения
+                        ShowSubsidiarySection = OBVEVO.Common.Settings.Instance.ManReportNShowSubsidiarySection, // Предполагаемые к привлечению по вознаграждению организации и лица
+                        ShowMailsSection = OBVEVO.Common.Settings.Instance.ManReportNShowMailsSection // Корреспонденция
                     };
                     break;
                 case "конкурсное производство":
                     settings.OtherDataSettings = new Models.Settings.OtherDataKP
                     {
-                        ShowActionReportSection = Settings.Instance.ManReportKPShowActionReportSection, // Отчет о своих действиях
-                        ShowCompleteMeetingsSection = Settings.Instance.ManReportKPShowCompleteMeetingsSection, // Сведения о собраниях
-                        ShowCurrentClaimsSection = Settings.Instance.ManReportKPShowCurrentClaimsSection, // Текущие требования кредиторов
-                        ShowExcludedFromKMSection = Settings.Instance.ManReportKPShowExceptionsFromKMSection, // Предложения об исключении из конкурсной массы
-                        ShowOtherDataSection = Settings.Instance.ManReportKPShowOtherDataSection, // Иные сведения
-                        ShowMailsSection = Settings.Instance.ManReportKPShowMailsSection // Корреспонденция
+                        ShowActionReportSection = OBVEVO.Common.Settings.Instance.ManReportKPShowActionReportSection, // Отчет о своих действиях
+                        ShowCompleteMeetingsSection = OBVEVO.Common.Settings.Instance.ManReportKPShowCompleteMeetingsSection, // Сведения о собраниях
+                        ShowCurrentClaimsSection = OBVEVO.Common.Settings.Instance.ManReportKPShowCurrentClaimsSection, // Текущие требования кредиторов
+                        ShowExcludedFromKMSection = OBVEVO.Common.Settings.Instance.ManReportKPShowExceptionsFromKMSection, // Предложения об исключении из конкурсной массы
+                        ShowOtherDataSection = OBVEVO.Common.Settings.Instance.ManReportKPShowOtherDataSection, // Иные сведения
+                        ShowMailsSection = OBVEVO.Common.Settings.Instance.ManReportKPShowMailsSection // Корреспонденция
                     };
                     break;
                 // External management has no settings of its own and reuses the
@@ -77,44 +77,44 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Helpers
                 case "внешнее управление":
                     settings.OtherDataSettings = new Models.Settings.OtherDataVU
                     {
-                        ShowActionReportSection = Settings.Instance.ManReportKPShowActionReportSection, // Отчет о своих действиях
-                        ShowCompleteMeetingsSection = Settings.Instance.ManReportKPShowCompleteMeetingsSection, // Сведения о собраниях
-                        ShowCurrentClaimsSection = Settings.Instance.ManReportKPShowCurrentClaimsSection, // Текущие требования кредиторов
-                        ShowOtherDataSection = Settings.Instance.ManReportKPShowOtherDataSection, // Иные сведения
+                        ShowActionReportSection = OBVEVO.Common.Settings.Instance.ManReportKPShowActionReportSection, // Отчет о своих действиях
+                        ShowCompleteMeetingsSection = OBVEVO.Common.Settings.Instance.ManReportKPShowCompleteMeetingsSection, // Сведения о собраниях
+                        ShowCurrentClaimsSection = OBVEVO.Common.Settings.Instance.ManReportKPShowCurrentClaimsSection, // Текущие требования кредиторов
+                        ShowOtherDataSection = OBVEVO.Common.Settings.Instance.ManReportKPShowOtherDataSection, // Иные сведения
                     };
                     break;
                 case "отсутствующий должник":
                     settings.OtherDataSettings = new Models.Settings.OtherDataOD
                     {
-                        ShowActionReportSection = Settings.Instance.ManReportODShowActionReportSection, // Отчет о своих действиях
-                        ShowCompleteMeetingsSection = Settings.Instance.ManReportODShowCompleteMeetingsSection, // Сведения о собраниях
-                        ShowCurrentClaimsSection = Settings.Instance.ManReportODShowCurrentClaimsSection, // Текущие требования кредиторов
-                        ShowExcludedFromKMSection = Settings.Instance.ManReportODShowExceptionsFromKMSection, // Предложения об исключении из конкурсной массы
-                        ShowOtherDataSection = Settings.Instance.ManReportODShowOtherDataSection, // Иные сведения
-                        ShowMailsSection = Settings.Instance.ManReportODShowMailsSection // Корреспонденция
+                        ShowActionReportSection = OBVEVO.Common.Settings.Instance.ManReportODShowActionReportSection, // Отчет о своих действиях
+                        ShowCompleteMeetingsSection = OBVEVO.Common.Settings.Instance.ManReportODShowCompleteMeetingsSection, // Сведения о собраниях
+                        ShowCurrentClaimsSection = OBVEVO.Common.Settings.Instance.ManReportODShowCurrentClaimsSection, // Текущие требования кредиторов
+                        ShowExcludedFromKMSection = OBVEVO.Common.Settings.Instance.ManReportODShowExceptionsFromKMSection, // Предложения об исключении из конкурсной массы
+                        ShowOtherDataSection = OBVEVO.Common.Settings.Instance.ManReportODShowOtherDataSection, // Иные сведения
+                        ShowMailsSection = OBVEVO.Common.Settings.Instance.ManReportODShowMailsSection // Корреспонденция
                     };
                     break;
                 case "реструктуризация долгов":
                     settings.OtherDataSettings = new Models.Settings.OtherDataRD
                     {
-                        ShowActionReportSection = Settings.Instance.ManReportRDShowActionReportSection, // Отчет о своих действиях
-                        ShowCompleteMeetingsSection = Settings.Instance.ManReportRDShowCompleteMeetingsSection, // Сведения о собраниях
+                        ShowActionReportSection = OBVEVO.Common.Settings.Instance.ManReportRDShowActionReportSection, // Отчет о своих действиях
+                        ShowCompleteMeetingsSection = OBVEVO.Common.Settings.Instance.ManReportRDShowCompleteMeetingsSection, // Сведения о собраниях
                         ShowCurrentClaimsSection = true, // Текущие требования кредиторов
-                        ShowExpenseSection = Settings.Instance.ManReportRDShowExpenseSection, // Информация о расходовании денежных средств
-                        ShowOtherDataSection = Settings.Instance.ManReportRDShowOtherDataSection, // Иные сведения
-                        ShowMailsSection = Settings.Instance.ManReportRDShowMailsSection // Корреспонденция
+                        ShowExpenseSection = OBVEVO.Common.Settings.Instance.ManReportRDShowExpenseSection, // Информация о расходовании денежных средств
+                        ShowOtherDataSection = OBVEVO.Common.Settings.Instance.ManReportRDShowOtherDataSection, // Иные сведения
+                        ShowMailsSection = OBVEVO.Common.Settings.Instance.ManReportRDShowMailsSection // Корреспонденция
                     };
                     break;
                 case "реализация имущества":
                     settings.OtherDataSettings = new Models.Settings.OtherDataRI
                     {
-                        ShowActionReportSection = Settings.Instance.ManReportRIShowActionReportSection, // Отчет о своих действиях
-                        ShowCompleteMeetingsSection = Settings.Instance.ManReportRIShowCompleteMeetingsSection, // Решения собраний кредиторов
+                        ShowActionReportSection = OBVEVO.Common.Settings.Instance.ManReportRIShowActionReportSection, // Отчет о своих действиях
+                        ShowCompleteMeetingsSection = OBVEVO.Common.Settings.Instance.ManReportRIShowCompleteMeetingsSection, // Решения собраний кредиторов
                         ShowCurrentClaimsSection = true, // Текущие требования кредиторов
-                        ShowLivingWageSection = Settings.Instance.ManReportRIShowLivingWageSection, // Сведения о величине прожиточного минимума
+                        ShowLivingWageSection = OBVEVO.Common.Settings.Instance.ManReportRIShowLivingWageSection, // Сведения о величине прожиточного минимума
                         ShowExcludedFromKMSection = true, // Предложения об исключении из конкурсной массы
-                        ShowOtherDataSection = Settings.Instance.ManReportRIShowOtherDataSection, // Иные сведения
-                        ShowMailsSection = Settings.Instance.ManReportRIShowMailsSection // Корреспонденция
+                        ShowOtherDataSection = OBVEVO.Common.Settings.Instance.ManReportRIShowOtherDataSection, // Иные сведения
+                        ShowMailsSection = OBVEVO.Common.Settings.Instance.ManReportRIShowMailsSection // Корреспонденция
                     };
                     break;
                 case "умерший должник":
@@ -124,13 +124,13 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Helpers
                     settings.TypicalManagerReportFormRI = true;
                     settings.OtherDataSettings = new Models.Settings.OtherDataUD
                     {
-                        ShowActionReportSection = Settings.Instance.ManReportRIShowActionReportSection, // Отчет о своих действиях
-                        ShowCompleteMeetingsSection = Settings.Instance.ManReportRIShowCompleteMeetingsSection, // Решения собраний кредиторов
+                        ShowActionReportSection = OBVEVO.Common.Settings.Instance.ManReportRIShowActionReportSection, // Отчет о своих действиях
+                        ShowCompleteMeetingsSection = OBVEVO.Common.Settings.Instance.ManReportRIShowCompleteMeetingsSection, // Решения собраний кредиторов
                         ShowCurrentClaimsSection = true, // Текущие требования кредиторов
-                        ShowLivingWageSection = Settings.Instance.ManReportRIShowLivingWageSection, // Сведения о величине прожиточного минимума
+                        ShowLivingWageSection = OBVEVO.Common.Settings.Instance.ManReportRIShowLivingWageSection, // Сведения о величине прожиточного минимума
                         ShowExcludedFromKMSection = true, // Предложения об исключении из конкурсной массы
-                        ShowOtherDataSection = Settings.Instance.ManReportRIShowOtherDataSection, // Иные сведения
-                        ShowMailsSection = Settings.Instance.ManReportRIShowMailsSection // Корреспонденция
+                        ShowOtherDataSection = OBVEVO.Common.Settings.Instance.ManReportRIShowOtherDataSection, // Иные сведения
+                        ShowMailsSection = OBVEVO.Common.Settings.Instance.ManReportRIShowMailsSection // Корреспонденция
                     };
                     break;
             }
