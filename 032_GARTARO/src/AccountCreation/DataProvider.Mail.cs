@@ -4,9 +4,9 @@ using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Data.BO.Mail;
-using OBVEVO.Data.ManagerProcedureDS;
-using OBVEVO.Data.MailDS;
-using OBVEVO.Data.MailOutDS;
+using static OBVEVO.Data.ManagerProcedureDS;
+using static OBVEVO.Data.MailDS;
+using static OBVEVO.Data.MailOutDS;
 using OBVEVO.Domain.Debtor.DebtorData;
 using System;
 using System.Collections.Generic;
@@ -218,7 +218,7 @@ namespace AccountCreation
                 {
                     if(mailOut.Istype_requestNull())
                     {
-                        sender = OBVEVO.Common.StringUtils.GetTextToPadezh(item.sender, OBVEVO.Domain.Declension.Padezh.Именительный);
+                        sender = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(item.sender, OBVEVO.Domain.Declension.Padezh.Nominative);
                     }
                     else if (mailOut.type_request == 13.ToString())
                     {
@@ -230,12 +230,12 @@ namespace AccountCreation
                         string Director = eColumn.DirectorFirstName;
                         if (!String.IsNullOrEmpty(Director))
                         {
-                            sender += ", " + GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(Director, OBVEVO.Domain.Declension.Padezh.Именительный, false);
+                            sender += ", " + GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(Director, OBVEVO.Domain.Declension.Padezh.Nominative, false);
                         }
                     }
                     else
                     {
-                        sender = OBVEVO.Common.StringUtils.GetTextToPadezh(item.sender, OBVEVO.Domain.Declension.Padezh.Именительный);
+                        sender = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(item.sender, OBVEVO.Domain.Declension.Padezh.Nominative);
                     }
                     if (item.Isreceipt_dateNull())
                     {

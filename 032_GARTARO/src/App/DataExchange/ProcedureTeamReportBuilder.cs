@@ -2,7 +2,7 @@ using GARTARO.Data.CS.ManagerProcedure.Report.Helpers;
 using GARTARO.Data.CS.ManagerProcedure.Report.Models;
 using Newtonsoft.Json;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.ManagerProcedureTeamDS;
+using static OBVEVO.Data.ManagerProcedureTeamDS;
 using OBVEVO.Domain.Procedures;
 using System;
 using System.Collections.Generic;
@@ -44,7 +44,7 @@ namespace App.DataExchange
                     name = (!row.IslastnameNull() ? row.lastname : string.Empty);
                 }
 
-                result.Add(value: new Специалист
+                result.Add(new Специалист
                 {
                     Тип = row.is_organization ? "Организация" : "Специалист",
                     Аккредитация = !row.IsaccreditationNull() ? row.accreditation : string.Empty,
