@@ -38,7 +38,7 @@ namespace GARTARO.FnsReportPreviewPersonal
                 try
                 {
                     var validator = new OBVEVO.DataExchange.Xml.OperatingInfoXmlValidator();
-                    validator.Validate(xmlStream, OBVEVO.DataExchange.DatamartExport.DatamartXmlTypes.FnsReportAu);
+                    validator.Validate(xmlStream, OBVEVO.DataExchange.DatamartExport.DatamartXmlTypes.ReportFNS);
                 }
                 catch(Exception e)
                 {

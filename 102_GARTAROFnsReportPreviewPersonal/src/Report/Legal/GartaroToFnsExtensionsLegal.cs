@@ -6,9 +6,10 @@ using Newtonsoft.Json.Linq;
 using System;
 using System.IO.Compression;
 using System.Text.RegularExpressions;
-using OBVEVO.Data.DBCommon;
+using static OBVEVO.Data.DBCommon;
 using OBVEVO.Common.CS.DataMap;
 using Newtonsoft.Json;
+using п401_009_01_02 = GARTARO.FnsReportPreviewPersonal;
 
 namespace GARTARO.FnsReportPreviewPersonal.Report.Legal
 {
@@ -642,7 +643,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Legal
                 ФайлДокументОтчетАУСвРаботникСвРабот property = new ФайлДокументОтчетАУСвРаботникСвРабот();
 
                 // Every employee gets a fake INN, because the source holds none.
-                property.ИННФЛ = Report.FnsReportConverterUtil.FakeInn();
+                property.ИННФЛ = Report.FnsReportConverterUtil.FakeInn(true);
                 property.ФИО = Report.FnsReportConverterUtil.flToFnsFIO(item.ФИО);
                 property.Должн = Report.FnsReportConverterUtil.PutCheckedValue(item.Должность);
                 property.Группа = fired == false ? ФайлДокументОтчетАУСвРаботникСвРаботГруппа.Item0 : ФайлДокументОтчетАУСвРаботникСвРаботГруппа.Item1;
@@ -739,9 +740,9 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Legal
         {
             ФайлДокументОтчетАУПривСпец property = new ФайлДокументОтчетАУПривСпец();
             property.НомДог = FnsReportConverterUtil.PutCheckedValue(value.Договор.Номер);
-            property.ДатаДог = FnsReportConverterUtil.DateValideAndFormat(value.Договор.Дата);
+            property.ДатаДог = FnsReportConverterUtil.DateValideAndFormat(value.Договор.Дата, true);
             // необязательное поле
-            property.ДатаОкон = FnsReportConverterUtil.DateValideAndFormat(value.Договор.Срок.Конец.Дата);
+            property.ДатаОкон = FnsReportConverterUtil.DateValideAndFormat(value.Договор.Срок.Конец.Дата, false);
             property.СуммВознаг = FnsReportConverterUtil.FormatSum(value.Оплата.Размер);
             property.ИсточОпл = FnsReportConverterUtil.PutCheckedValue(value.Оплата.Источник);
 
@@ -1026,7 +1027,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Legal
             ФайлДокументОтчетАУСвТретЛиц property = new ФайлДокументОтчетАУСвТретЛиц();
             property.СуммТреб = FnsReportConverterUtil.FormatSum(subsidiary.Сумма_требований);
             // не обязательное поле - фикция если не дата
-            property.ДатаТреб = FnsReportConverterUtil.DateValideAndFormat(subsidiary.Дата_требований);
+            property.ДатаТреб = FnsReportConverterUtil.DateValideAndFormat(subsidiary.Дата_требований, true);
             // не обязательное поле
             property.РезПрРаб = FnsReportConverterUtil.Truncate(subsidiary.Результат, 1000);
             property.РезПрРаб = FnsReportConverterUtil.PutCheckedValue(property.РезПрРаб);

@@ -5,6 +5,7 @@ using System.Text;
 using GARTARO.ReportPreviewPersonal.Report;
 using GARTARO.ReportPreviewPersonal.Report.Models;
 using GARTARO.Common.CS;
+using СведенияОСубсидиарке = GARTARO.Data.CS.ManagerProcedure.Report.Models.СведенияОСубсидиарке;
 
 namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
 {

@@ -1,14 +1,15 @@
 using GARTARO.ReportPreviewPersonal.Report;
 using GARTARO.ReportPreviewPersonal.Report.Models;
-using GARTARO.FnsReportPreviewPersonal.Report.Pesonal.Arbitration;
+using СРО = GARTARO.Data.CS.ManagerProcedure.Report.Models.СРО;
+using Страхование = GARTARO.Data.CS.ManagerProcedure.Report.Models.Страхование;
+using СведенияОСубсидиарке = GARTARO.Data.CS.ManagerProcedure.Report.Models.СведенияОСубсидиарке;
+using Субсидиарка = GARTARO.Data.CS.ManagerProcedure.Report.Models.Субсидиарка;
 using System;
 using System.Linq;
 using System.Text.RegularExpressions;
 using Newtonsoft.Json.Linq;
-using OBVEVO.Data.DBCommon;
+using static OBVEVO.Data.DBCommon;
 using OBVEVO.Common.CS.DataMap;
-using GARTARO.FnsReportPreviewPersonal.Report.Util;
-using GARTARO.DataExchange.DBModel;
 
 namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
 {
@@ -206,7 +207,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
                     fnsValue.ОКВЭД = matches[0].Value.ToString();
                 }
             }
-            var accounts = new System.Collections.Generic.List<GARTARO.FnsReportPreviewPersonal.Report.Pesonal.Arbitration.СчетКартТип>();
+            var accounts = new System.Collections.Generic.List<СчетКартТип>();
             // Cards are listed before accounts in СвСчетКарт. Both collections must be non-null.
             foreach (var card in value.Банковские_карты_должника)
             {
@@ -924,8 +925,11 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
             var target = new System.Collections.Generic.List<ФайлДокументОтчетАУСвТретЛиц>();
             foreach (var item in value.Список_субсидиарок)
             {
-                // The attracted-persons text is passed in as the name of a single natural person.
-                target.Add(item.toFns(item.Привлечённые_лица));
+                // One record per person held liable, as in the legal entities' export.
+                foreach (var kdl in item.Привлечённые_лица)
+                {
+                    target.Add(item.toFns(kdl.Наименование));
+                }
             }
             return target.ToArray();
         }
