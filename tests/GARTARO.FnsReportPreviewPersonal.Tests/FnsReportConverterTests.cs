@@ -1,4 +1,5 @@
 using System.IO;
+using System.Text;
 using System.Xml.Linq;
 using System.Xml.Serialization;
 using GARTARO.FnsReportPreviewPersonal;
@@ -7,7 +8,8 @@ using Xunit;
 
 /// <summary>
 /// The FNS export of an individual's report as the desktop program runs it (MainController
-/// ExportReportToXml): the report model goes through FnsReportConverter and the file is serialized.
+/// ExportReportToXml): the report model goes through FnsReportConverter, the file is serialized and checked
+/// against the FNS schema.
 /// </summary>
 public class FnsReportConverterTests
 {
@@ -49,9 +51,11 @@ public class FnsReportConverterTests
         Assert.Equal("N_Иванов_ИС_(РИ)", FnsReportConverter.formatFileName(model, true));
         Файл document = FnsReportConverter.buildFnsFileDocument(model);
 
-        var xml = new StringWriter();
+        var xml = new MemoryStream();
         new XmlSerializer(document.GetType()).Serialize(xml, document);
-        XElement root = XElement.Parse(xml.ToString());
+        xml.Position = 0;
+        Assert.Null(FnsReportConverter.validateByXsdScheme(xml));
+        XElement root = XElement.Parse(Encoding.UTF8.GetString(xml.ToArray()));
         Assert.Equal("Файл", root.Name.LocalName);
         Assert.Equal("5.01", (string)root.Attribute("ВерсФорм"));
         Assert.StartsWith("UT_OTCHAUDT_", (string)root.Attribute("ИдФайл"));
