@@ -66,4 +66,41 @@ public class FnsReportConverterTests
         XElement claim = report.Element("СвРазмТреб");
         Assert.Equal("ООО Ромашка", (string)claim.Element("СвКредЮЛ").Attribute("НаимОрг"));
     }
+
+    private const string LegalReport = @"<Оперативно_рабочая_информация_для_отчёта_АУ_по_процедуре xmlns=""http://tempuri.org/report-scheme.xsd"">
+  <Дата_отчета>05.03.2024</Дата_отчета>
+  <Тип_процедуры>Конкурсное производство</Тип_процедуры>
+  <Арбитражный_управляющий>
+    <Фамилия>Петров</Фамилия><Имя>Пётр</Имя><Отчество>Петрович</Отчество><ИНН>771234567890</ИНН>
+    <СРО><Наименование>СРО АУ</Наименование><ИНН>7701234567</ИНН></СРО>
+    <Доп_страхование />
+  </Арбитражный_управляющий>
+  <Должник><Наименование>ООО Ромашка</Наименование><ИНН>7707083893</ИНН><Банковские_карты_должника /><Счета_должника /></Должник>
+  <Судебное_дело><Даты><Введена_процедура>01.02.2024</Введена_процедура></Даты></Судебное_дело>
+  <Привлеченные_специалисты /><Жалобы_На_Действия_АУ /><Информация_о_мерах />
+  <Реестродержатель />
+  <Формирование_реестра><Публикация_о_введении /><Дата_закрытия_реестра>5 марта 2024 г.</Дата_закрытия_реестра></Формирование_реестра>
+  <Сведения_о_требованиях_кредиторов><Список_требований_кредиторов /></Сведения_о_требованиях_кредиторов>
+  <Сведения_о_текущих_требованиях><Текущие_требования_очереди /></Сведения_о_текущих_требованиях>
+  <Расходы_на_процедуру><Расходы /></Расходы_на_процедуру>
+  <Сведения_о_процедуре><Процедура_КП><Поступившие_денежные_средства /></Процедура_КП></Сведения_о_процедуре>
+</Оперативно_рабочая_информация_для_отчёта_АУ_по_процедуре>";
+
+    [Fact]
+    public void LegalEntityReportIsWrittenAsFnsFile()
+    {
+        var model = (GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ)new XmlSerializer(
+            typeof(GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ)).Deserialize(new StringReader(LegalReport));
+
+        Assert.Equal("N_ООО_Ромашка_(КП)", FnsReportConverter.formatFileName(model, true));
+        Файл document = FnsReportConverter.buildFnsFileDocument(model);
+
+        var xml = new MemoryStream();
+        new XmlSerializer(document.GetType()).Serialize(xml, document);
+        xml.Position = 0;
+        Assert.Null(FnsReportConverter.validateByXsdScheme(xml));
+        XElement report = XElement.Parse(Encoding.UTF8.GetString(xml.ToArray())).Element("Документ").Element("ОтчетАУ");
+        Assert.Equal("1", (string)report.Attribute("ТипПроц"));
+        Assert.Equal("ООО Ромашка", (string)report.Element("СвДолж").Element("СвДолжЮЛ").Attribute("НаимОрг"));
+    }
 }
