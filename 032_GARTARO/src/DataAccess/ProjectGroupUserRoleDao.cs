@@ -8,6 +8,7 @@ using log4net;
 
 using GARTARO.Data.CS;
 using OBVEVO.Data;
+using GARTARO.Data.CS.UserPermission.DAO.Datasets;
 using GARTARO.Domain;
 
 namespace DataAccess

@@ -1917,3 +1917,25 @@ CREATE TABLE MajorBank (
     region text,
     bik text
 );
+
+-- ds6
+-- Project groups and the users' roles in them (032 ProjectGroupDao, RoleDao, ProjectGroupUserRoleDao): a new group's
+-- id is read back with lastval(); the roles' ids are their access levels (096 CommandUserRole: 1 superuser ... 5 no access).
+CREATE TABLE ProjectGroup (
+    project_group_id serial PRIMARY KEY,
+    title text,
+    description text
+);
+CREATE TABLE Role (
+    role_id integer PRIMARY KEY,
+    access_level integer,
+    title text,
+    description text
+);
+INSERT INTO Role (role_id, access_level, title) VALUES
+    (1, 1, 'Суперпользователь'), (2, 2, 'Руководитель'), (3, 3, 'Сотрудник'), (4, 4, 'Гость'), (5, 5, 'Нет доступа');
+-- Whether a user is told of his tasks is a flag (032 UserDao, 004 UserDAO read it as one).
+ALTER TABLE UserList ALTER COLUMN notify_about_task TYPE boolean USING notify_about_task::boolean;
+-- The courts' register revision and case-number prefix, kept on their Contact rows (032 CourtContactDao).
+ALTER TABLE Contact ADD COLUMN IF NOT EXISTS revision bigint;
+ALTER TABLE Contact ADD COLUMN IF NOT EXISTS number_prefix varchar(255);

@@ -615,6 +615,8 @@ namespace Interop.Datamart
         DMStatisticSection_WO_ManReport_AttachedDocs,
         DMStatisticSection_WO_ManReport_AttachedDocumentDeleteAll,
         DMStatisticSection_WO_ManReport_AttachedDocumentUpload,
-        FormReportsRPP
+        FormReportsRPP,
+        // 032 court directory sync: the courts updated from the register
+        SPR_COURT_UPDATE
     }
 }

@@ -1,5 +1,6 @@
 using GARTARO.Data.CS;
 using OBVEVO.Data;
+using GARTARO.Data.CS.CourtContact.Dataset;
 using GARTARO.Data.CS.CourtContact.Model;
 using App.DataExchange;
 using System;

@@ -338,7 +338,7 @@ Partial Public Class UserDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddUserRow(ByVal user_id As System.Guid, ByVal accesslevel As Integer, ByVal account_summary_settings As String, ByVal data_exchange_finish As Date, ByVal data_exchange_settings As String, ByVal email As String, ByVal fullname As String, ByVal login As String, ByVal manager_id As System.Guid, ByVal notify_about_task As String, ByVal open_create_form_claim_cur As Boolean, ByVal password As String, ByVal position As String, ByVal scheduller_options As String, ByVal settings_auto_exclude_living_wage As Short) As UserRow
+        Public Overloads Function AddUserRow(ByVal user_id As System.Guid, ByVal accesslevel As Integer, ByVal account_summary_settings As String, ByVal data_exchange_finish As Date, ByVal data_exchange_settings As String, ByVal email As String, ByVal fullname As String, ByVal login As String, ByVal manager_id As System.Guid, ByVal notify_about_task As Boolean, ByVal open_create_form_claim_cur As Boolean, ByVal password As String, ByVal position As String, ByVal scheduller_options As String, ByVal settings_auto_exclude_living_wage As Short) As UserRow
             Dim rowUserRow As UserRow = CType(Me.NewRow,UserRow)
             rowUserRow.ItemArray = New Object() {user_id, accesslevel, account_summary_settings, data_exchange_finish, data_exchange_settings, email, fullname, login, manager_id, notify_about_task, open_create_form_claim_cur, password, position, scheduller_options, settings_auto_exclude_living_wage}
             Me.Rows.Add(rowUserRow)
@@ -395,7 +395,7 @@ Partial Public Class UserDS
             Me.Columns.Add(Me.columnlogin)
             Me.columnmanager_id = New System.Data.DataColumn("manager_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnmanager_id)
-            Me.columnnotify_about_task = New System.Data.DataColumn("notify_about_task", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnnotify_about_task = New System.Data.DataColumn("notify_about_task", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnnotify_about_task)
             Me.columnopen_create_form_claim_cur = New System.Data.DataColumn("open_create_form_claim_cur", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnopen_create_form_claim_cur)
@@ -581,10 +581,10 @@ Partial Public Class UserDS
             End Set
         End Property
         
-        Public Property notify_about_task() As String
+        Public Property notify_about_task() As Boolean
             Get
                 Try 
-                    Return CType(Me(Me.tableUser.notify_about_taskColumn),String)
+                    Return CType(Me(Me.tableUser.notify_about_taskColumn),Boolean)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try

@@ -8,6 +8,7 @@ using System.Windows.Forms;
 using System.Windows.Input;
 using GARTARO.Data.CS.CourtContact.CourtSync.Common;
 using OBVEVO.Data;
+using GARTARO.Data.CS.CourtContact.Dataset;
 using GARTARO.Data.CS.CourtContact.Model;
 using App.DataExchange;
 using App.DebtorContacts;
