@@ -499,11 +499,11 @@ namespace GARTARO.Data.CS.CourtContact.Dataset {
             
             public string name {
                 get {
-                    try {
-                        return ((string)(this[this.tableCourt.nameColumn]));
+                    if (this.IsnameNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableCourt.nameColumn]));
                     }
                 }
                 set {
@@ -527,11 +527,11 @@ namespace GARTARO.Data.CS.CourtContact.Dataset {
             
             public string inn {
                 get {
-                    try {
-                        return ((string)(this[this.tableCourt.innColumn]));
+                    if (this.IsinnNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableCourt.innColumn]));
                     }
                 }
                 set {
@@ -569,11 +569,11 @@ namespace GARTARO.Data.CS.CourtContact.Dataset {
             
             public string post_index {
                 get {
-                    try {
-                        return ((string)(this[this.tableCourt.post_indexColumn]));
+                    if (this.Ispost_indexNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableCourt.post_indexColumn]));
                     }
                 }
                 set {
@@ -583,11 +583,11 @@ namespace GARTARO.Data.CS.CourtContact.Dataset {
             
             public string region1 {
                 get {
-                    try {
-                        return ((string)(this[this.tableCourt.region1Column]));
+                    if (this.Isregion1Null()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableCourt.region1Column]));
                     }
                 }
                 set {
@@ -597,11 +597,11 @@ namespace GARTARO.Data.CS.CourtContact.Dataset {
             
             public string city {
                 get {
-                    try {
-                        return ((string)(this[this.tableCourt.cityColumn]));
+                    if (this.IscityNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableCourt.cityColumn]));
                     }
                 }
                 set {
@@ -611,11 +611,11 @@ namespace GARTARO.Data.CS.CourtContact.Dataset {
             
             public string a_address {
                 get {
-                    try {
-                        return ((string)(this[this.tableCourt.a_addressColumn]));
+                    if (this.Isa_addressNull()) {
+                        return string.Empty;
                     }
-                    catch (System.InvalidCastException e) {
-                        throw new System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e);
+                    else {
+                        return ((string)(this[this.tableCourt.a_addressColumn]));
                     }
                 }
                 set {
