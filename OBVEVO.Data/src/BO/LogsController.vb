@@ -47,7 +47,7 @@ Public Class LogsController
     Private Shared Sub Write(ByVal transaction As IDbTransaction, ByVal manProcId As Guid, ByVal userId As Guid, ByVal actEvent As String, ByVal nameSection As String, ByVal description As String,
                              ByVal tableName As String, ByVal recordId As Guid, ByVal documentId As Guid, ByVal recordDate As Date, ByVal filePath As String)
         Call New BO.BOQuery(transaction).Run(
-            "INSERT INTO Logs (log_id, manproc_id, user_id, act_event, name_section, description, table_name, record_id, document_id, date_change, file_path) " &
+            "INSERT INTO Logs (logs_id, manproc_id, author, act_event, name_section, description, name_table, id_record, document_id, date_change, file_path) " &
             "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10)",
             Guid.NewGuid(), Id(manProcId), Id(userId), DBCommon.DBValue(actEvent), DBCommon.DBValue(nameSection), DBCommon.DBValue(description),
             DBCommon.DBValue(tableName), Id(recordId), Id(documentId), If(recordDate.Year <= 1900, Date.Now, recordDate), DBCommon.DBValue(filePath))
@@ -62,11 +62,11 @@ Public Class LogsController
         Dim text As Func(Of String, String) = Function(column) If(row.IsNull(column), String.Empty, Convert.ToString(row(column)))
         Dim id As Func(Of String, Guid) = Function(column) If(row.IsNull(column), Guid.Empty, CType(row(column), Guid))
         Return New LogInfo() With {
-            .LogId = id("log_id"), .ManProcId = id("manproc_id"), .UserId = id("user_id"), .RecordId = id("record_id"),
+            .LogId = id("logs_id"), .ManProcId = id("manproc_id"), .UserId = id("author"), .RecordId = id("id_record"),
             .RecordDate = If(row.Isdate_changeNull(), Date.MinValue, row.date_change),
             .ActionType = [Enum].GetValues(GetType(ActionType)).Cast(Of ActionType)().FirstOrDefault(Function(a) a.GetDatabaseValue() = text("act_event")),
             .SectionType = [Enum].GetValues(GetType(SectionType)).Cast(Of SectionType)().FirstOrDefault(Function(s) s.GetDatabaseValue() = text("name_section")),
-            .Description = text("description"), .TableName = text("table_name"), .FilePath = text("file_path")}
+            .Description = text("description"), .TableName = text("name_table"), .FilePath = text("file_path")}
     End Function
 
 End Class

@@ -1939,3 +1939,9 @@ ALTER TABLE UserList ALTER COLUMN notify_about_task TYPE boolean USING notify_ab
 -- The courts' register revision and case-number prefix, kept on their Contact rows (032 CourtContactDao).
 ALTER TABLE Contact ADD COLUMN IF NOT EXISTS revision bigint;
 ALTER TABLE Contact ADD COLUMN IF NOT EXISTS number_prefix varchar(255);
+-- The journal's key, author, record and table columns carry the names the given SQL writes (069 ActionLogDAO,
+-- 032 BankStatementDao and CreditorDataAccess).
+ALTER TABLE Logs RENAME COLUMN log_id TO logs_id;
+ALTER TABLE Logs RENAME COLUMN user_id TO author;
+ALTER TABLE Logs RENAME COLUMN table_name TO name_table;
+ALTER TABLE Logs RENAME COLUMN record_id TO id_record;

@@ -181,13 +181,13 @@ Partial Public Class LogsDS
         
         Private columnname_section As System.Data.DataColumn
         
-        Private columnlog_id As System.Data.DataColumn
+        Private columnlogs_id As System.Data.DataColumn
         
-        Private columnuser_id As System.Data.DataColumn
+        Private columnauthor As System.Data.DataColumn
         
-        Private columntable_name As System.Data.DataColumn
+        Private columnname_table As System.Data.DataColumn
         
-        Private columnrecord_id As System.Data.DataColumn
+        Private columnid_record As System.Data.DataColumn
         
         Private columndocument_id As System.Data.DataColumn
         
@@ -276,27 +276,27 @@ Partial Public Class LogsDS
             End Get
         End Property
         
-        Public ReadOnly Property log_idColumn() As System.Data.DataColumn
+        Public ReadOnly Property logs_idColumn() As System.Data.DataColumn
             Get
-                Return Me.columnlog_id
+                Return Me.columnlogs_id
             End Get
         End Property
         
-        Public ReadOnly Property user_idColumn() As System.Data.DataColumn
+        Public ReadOnly Property authorColumn() As System.Data.DataColumn
             Get
-                Return Me.columnuser_id
+                Return Me.columnauthor
             End Get
         End Property
         
-        Public ReadOnly Property table_nameColumn() As System.Data.DataColumn
+        Public ReadOnly Property name_tableColumn() As System.Data.DataColumn
             Get
-                Return Me.columntable_name
+                Return Me.columnname_table
             End Get
         End Property
         
-        Public ReadOnly Property record_idColumn() As System.Data.DataColumn
+        Public ReadOnly Property id_recordColumn() As System.Data.DataColumn
             Get
-                Return Me.columnrecord_id
+                Return Me.columnid_record
             End Get
         End Property
         
@@ -330,9 +330,9 @@ Partial Public Class LogsDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddLogsRow(ByVal _debtor_name As String, ByVal _procedure_name As String, ByVal _user_name As String, ByVal act_event As String, ByVal date_change As Date, ByVal description As String, ByVal manproc_id As System.Guid, ByVal name_section As String, ByVal log_id As System.Guid, ByVal user_id As System.Guid, ByVal table_name As String, ByVal record_id As System.Guid, ByVal document_id As System.Guid, ByVal file_path As String) As LogsRow
+        Public Overloads Function AddLogsRow(ByVal _debtor_name As String, ByVal _procedure_name As String, ByVal _user_name As String, ByVal act_event As String, ByVal date_change As Date, ByVal description As String, ByVal manproc_id As System.Guid, ByVal name_section As String, ByVal logs_id As System.Guid, ByVal author As System.Guid, ByVal name_table As String, ByVal id_record As System.Guid, ByVal document_id As System.Guid, ByVal file_path As String) As LogsRow
             Dim rowLogsRow As LogsRow = CType(Me.NewRow,LogsRow)
-            rowLogsRow.ItemArray = New Object() {_debtor_name, _procedure_name, _user_name, act_event, date_change, description, manproc_id, name_section, log_id, user_id, table_name, record_id, document_id, file_path}
+            rowLogsRow.ItemArray = New Object() {_debtor_name, _procedure_name, _user_name, act_event, date_change, description, manproc_id, name_section, logs_id, author, name_table, id_record, document_id, file_path}
             Me.Rows.Add(rowLogsRow)
             Return rowLogsRow
         End Function
@@ -355,10 +355,10 @@ Partial Public Class LogsDS
             Me.columndescription = Me.Columns("description")
             Me.columnmanproc_id = Me.Columns("manproc_id")
             Me.columnname_section = Me.Columns("name_section")
-            Me.columnlog_id = Me.Columns("log_id")
-            Me.columnuser_id = Me.Columns("user_id")
-            Me.columntable_name = Me.Columns("table_name")
-            Me.columnrecord_id = Me.Columns("record_id")
+            Me.columnlogs_id = Me.Columns("logs_id")
+            Me.columnauthor = Me.Columns("author")
+            Me.columnname_table = Me.Columns("name_table")
+            Me.columnid_record = Me.Columns("id_record")
             Me.columndocument_id = Me.Columns("document_id")
             Me.columnfile_path = Me.Columns("file_path")
         End Sub
@@ -380,14 +380,14 @@ Partial Public Class LogsDS
             Me.Columns.Add(Me.columnmanproc_id)
             Me.columnname_section = New System.Data.DataColumn("name_section", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnname_section)
-            Me.columnlog_id = New System.Data.DataColumn("log_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
-            Me.Columns.Add(Me.columnlog_id)
-            Me.columnuser_id = New System.Data.DataColumn("user_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
-            Me.Columns.Add(Me.columnuser_id)
-            Me.columntable_name = New System.Data.DataColumn("table_name", GetType(String), Nothing, System.Data.MappingType.Element)
-            Me.Columns.Add(Me.columntable_name)
-            Me.columnrecord_id = New System.Data.DataColumn("record_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
-            Me.Columns.Add(Me.columnrecord_id)
+            Me.columnlogs_id = New System.Data.DataColumn("logs_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnlogs_id)
+            Me.columnauthor = New System.Data.DataColumn("author", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnauthor)
+            Me.columnname_table = New System.Data.DataColumn("name_table", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnname_table)
+            Me.columnid_record = New System.Data.DataColumn("id_record", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnid_record)
             Me.columndocument_id = New System.Data.DataColumn("document_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columndocument_id)
             Me.columnfile_path = New System.Data.DataColumn("file_path", GetType(String), Nothing, System.Data.MappingType.Element)
@@ -554,55 +554,55 @@ Partial Public Class LogsDS
             End Set
         End Property
         
-        Public Property log_id() As System.Guid
+        Public Property logs_id() As System.Guid
             Get
                 Try 
-                    Return CType(Me(Me.tableLogs.log_idColumn),System.Guid)
+                    Return CType(Me(Me.tableLogs.logs_idColumn),System.Guid)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
             End Get
             Set
-                Me(Me.tableLogs.log_idColumn) = value
+                Me(Me.tableLogs.logs_idColumn) = value
             End Set
         End Property
         
-        Public Property user_id() As System.Guid
+        Public Property author() As System.Guid
             Get
                 Try 
-                    Return CType(Me(Me.tableLogs.user_idColumn),System.Guid)
+                    Return CType(Me(Me.tableLogs.authorColumn),System.Guid)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
             End Get
             Set
-                Me(Me.tableLogs.user_idColumn) = value
+                Me(Me.tableLogs.authorColumn) = value
             End Set
         End Property
         
-        Public Property table_name() As String
+        Public Property name_table() As String
             Get
                 Try 
-                    Return CType(Me(Me.tableLogs.table_nameColumn),String)
+                    Return CType(Me(Me.tableLogs.name_tableColumn),String)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
             End Get
             Set
-                Me(Me.tableLogs.table_nameColumn) = value
+                Me(Me.tableLogs.name_tableColumn) = value
             End Set
         End Property
         
-        Public Property record_id() As System.Guid
+        Public Property id_record() As System.Guid
             Get
                 Try 
-                    Return CType(Me(Me.tableLogs.record_idColumn),System.Guid)
+                    Return CType(Me(Me.tableLogs.id_recordColumn),System.Guid)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
             End Get
             Set
-                Me(Me.tableLogs.record_idColumn) = value
+                Me(Me.tableLogs.id_recordColumn) = value
             End Set
         End Property
         
@@ -696,36 +696,36 @@ Partial Public Class LogsDS
             Me(Me.tableLogs.name_sectionColumn) = System.Convert.DBNull
         End Sub
         
-        Public Function Islog_idNull() As Boolean
-            Return Me.IsNull(Me.tableLogs.log_idColumn)
+        Public Function Islogs_idNull() As Boolean
+            Return Me.IsNull(Me.tableLogs.logs_idColumn)
         End Function
         
-        Public Sub Setlog_idNull()
-            Me(Me.tableLogs.log_idColumn) = System.Convert.DBNull
+        Public Sub Setlogs_idNull()
+            Me(Me.tableLogs.logs_idColumn) = System.Convert.DBNull
         End Sub
         
-        Public Function Isuser_idNull() As Boolean
-            Return Me.IsNull(Me.tableLogs.user_idColumn)
+        Public Function IsauthorNull() As Boolean
+            Return Me.IsNull(Me.tableLogs.authorColumn)
         End Function
         
-        Public Sub Setuser_idNull()
-            Me(Me.tableLogs.user_idColumn) = System.Convert.DBNull
+        Public Sub SetauthorNull()
+            Me(Me.tableLogs.authorColumn) = System.Convert.DBNull
         End Sub
         
-        Public Function Istable_nameNull() As Boolean
-            Return Me.IsNull(Me.tableLogs.table_nameColumn)
+        Public Function Isname_tableNull() As Boolean
+            Return Me.IsNull(Me.tableLogs.name_tableColumn)
         End Function
         
-        Public Sub Settable_nameNull()
-            Me(Me.tableLogs.table_nameColumn) = System.Convert.DBNull
+        Public Sub Setname_tableNull()
+            Me(Me.tableLogs.name_tableColumn) = System.Convert.DBNull
         End Sub
         
-        Public Function Isrecord_idNull() As Boolean
-            Return Me.IsNull(Me.tableLogs.record_idColumn)
+        Public Function Isid_recordNull() As Boolean
+            Return Me.IsNull(Me.tableLogs.id_recordColumn)
         End Function
         
-        Public Sub Setrecord_idNull()
-            Me(Me.tableLogs.record_idColumn) = System.Convert.DBNull
+        Public Sub Setid_recordNull()
+            Me(Me.tableLogs.id_recordColumn) = System.Convert.DBNull
         End Sub
         
         Public Function Isdocument_idNull() As Boolean

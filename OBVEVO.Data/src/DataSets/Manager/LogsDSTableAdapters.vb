@@ -18,7 +18,7 @@ Namespace LogsDSTableAdapters
                 "FROM (((Logs AS L LEFT JOIN ManagerProcedure AS MP ON MP.manproc_id = L.manproc_id) " &
                 "LEFT JOIN Deptor AS D ON D.deptor_id = MP.deptor_id) " &
                 "LEFT JOIN ProcedureList AS P ON P.procedure_id = MP.procedure_id) " &
-                "LEFT JOIN UserList AS U ON U.user_id = L.user_id", "log_id")
+                "LEFT JOIN UserList AS U ON U.user_id = L.author", "logs_id")
         End Sub
 
         Public Function Fill(ByVal table As LogsDS.LogsDataTable) As Integer
@@ -41,7 +41,7 @@ Namespace LogsDSTableAdapters
             Return Convert.ToInt32(Scalar(
                 "SELECT COUNT(*) FROM (((Logs AS L LEFT JOIN ManagerProcedure AS MP ON MP.manproc_id = L.manproc_id) " &
                 "LEFT JOIN Deptor AS D ON D.deptor_id = MP.deptor_id) LEFT JOIN ProcedureList AS P ON P.procedure_id = MP.procedure_id) " &
-                "LEFT JOIN UserList AS U ON U.user_id = L.user_id" & If(condition = "", "", " WHERE " & condition), values.ToArray()))
+                "LEFT JOIN UserList AS U ON U.user_id = L.author" & If(condition = "", "", " WHERE " & condition), values.ToArray()))
         End Function
 
         Private Shared Function Where(ByVal filter As UserActionLogFilter, ByVal values As List(Of Object)) As String
