@@ -2,6 +2,7 @@ using OBVEVO.Data;
 using GARTARO.Data.CS.ImportBankStatement.Forms.CurClaimProps;
 using GARTARO.Data.CS.ImportBankStatement.Model;
 using App.Contacts;
+using ClaimInfo = App.Contacts.ClaimInfo;
 using App.DebtorContacts;
 using BankStatementImport;
 using System;

@@ -19,7 +19,7 @@ namespace DataAccess
         private readonly Guid _manprocId;
         private readonly Guid _authorId;
         private readonly bool _isSaveLog;
-        private ImportBankStatementDA _da;
+        private BankStatementDao _da;
 
         public StatementOperationImporter(IDbConnection conn, Guid manprocId, Guid authorId, bool isSaveLog)
         {
@@ -27,7 +27,7 @@ namespace DataAccess
             this._manprocId = manprocId;
             this._authorId = authorId;
             this._isSaveLog = isSaveLog;
-            this._da = new ImportBankStatementDA(conn);
+            this._da = new BankStatementDao(conn);
         }
 
         /// <summary>
@@ -128,10 +128,10 @@ namespace DataAccess
                 int moveSortCore = this.TransformMoveSortOld(eColumn.Queue);
                 // Reuses the creditor's registry entry for this contact and queue if one exists,
                 // and otherwise creates one with the next line number in that queue.
-                var registryId = this._da.GetRegistryId(eColumn.ContactId, moveSortCore, this._manprocId, transaction);
+                var registryId = this._da.FindCreditorRegistryId(eColumn.ContactId, moveSortCore, this._manprocId, transaction);
                 if (registryId.HasValue == false)
                 {
-                    int lineNum = this._da.GetMaxRegistryNumberLine(moveSortCore, this._manprocId, transaction);
+                    int lineNum = this._da.GetMaxRegistryLineNumber(moveSortCore, this._manprocId, transaction);
                     lineNum++;
                     var registry = this.CreateCreditorRegistryEntity(eColumn, lineNum);
                     this._da.InsertCreditorRegistry(registry, transaction);
@@ -158,7 +158,7 @@ namespace DataAccess
 
                 // The claim id is set on the operation only after the claim exists, because the
                 // operation is inserted first with no claim.
-                this._da.UpdateAccountTransactionCurClaimid(transactionOut.TransactionId, claim.ClaimId, transaction);
+                this._da.UpdateAccountTransactionClaimId(transactionOut.TransactionId, claim.ClaimId, transaction);
             }
         }
 
@@ -188,7 +188,7 @@ namespace DataAccess
             }
             else
             {
-                outcomeSum = this._da.GetAccountTransactionSum(eColumn.ConnectedOutcomeId, transaction);
+                outcomeSum = this._da.GetTransactionAmount(eColumn.ConnectedOutcomeId, transaction);
                 if (outcomeSum.HasValue)
                 {
                     creditorContactsInfo.Add(eColumn.ConnectedOutcomeId, outcomeSum.Value);
@@ -235,7 +235,7 @@ namespace DataAccess
             DataCreditorClaim curClaim = null;
             if (eColumn.CurClaimId != Guid.Empty)
             {
-                curClaim = this._da.GetCreditorClaimById(eColumn.CurClaimId, transaction);
+                curClaim = this._da.GetCreditorClaim(eColumn.CurClaimId, transaction);
                 if (curClaim == null)
                 {
                     WriteConnectedOutcomeWarning(eColumn, "связанный расход не является текущим требованием");
@@ -257,12 +257,12 @@ namespace DataAccess
 
                 // Payment history ids of the linked claim, used to check that the expense's own
                 // payment belongs to that claim.
-                IEnumerable<Guid> outcomes1Ids = this._da.GetCreditorClaimHistoryClaimIdByClaimId(curClaim.ClaimId, transaction);
+                IEnumerable<Guid> outcomes1Ids = this._da.GetHistoryIdsByClaim(curClaim.ClaimId, transaction);
 
                 var outcome1Count = outcomes1Ids.Count();
 
                 IEnumerable<Guid> outcome2Ids = null;
-                outcome2Ids = this._da.GetCreditorClaimHistoryClaimByAccountTransaction(eColumn.ConnectedOutcomeId, transaction);
+                outcome2Ids = this._da.GetHistoryIdsByOutcome(eColumn.ConnectedOutcomeId, transaction);
                 // An expense may be the payment of at most one claim history row; more than one is
                 // rejected.
                 if (outcome2Ids.Count() > 1)
@@ -284,7 +284,7 @@ namespace DataAccess
             {
                 // Without a linked claim the expense must not be the payment of any claim history
                 // row.
-                var outcomeIds = this._da.GetCreditorClaimHistoryClaimByAccountTransaction(eColumn.ConnectedOutcomeId, transaction);
+                var outcomeIds = this._da.GetHistoryIdsByOutcome(eColumn.ConnectedOutcomeId, transaction);
                 if (outcomeIds.Any())
                 {
                     WriteConnectedOutcomeWarning(eColumn, "связанный расход не ссылается на текущее требование, но при этом является расходом на погашение текущего требования");
@@ -328,7 +328,7 @@ namespace DataAccess
             // it is needed only to build the difference text.
             if (this._isSaveLog)
             {
-                oldOut = this._da.GetAccountTransactionById(eColumn.ConnectedOutcomeId, transaction);
+                oldOut = this._da.GetAccountTransaction(eColumn.ConnectedOutcomeId, transaction);
             }
 
             DataAccountTransaction newOut = new DataAccountTransaction();
@@ -361,10 +361,10 @@ namespace DataAccess
             DataCreditorClaim newClaim = null;
             // The claim is reread and logged only if the update reports a changed row and logging
             // is on; the old values read here are already the updated ones.
-            if (this._da.UpdateCreditorClaim(eColumn.CurClaimId, newOut.TransactionId, eColumn.PaymentDate.Date, transaction) && this._isSaveLog)
+            if (this._da.UpdateClaimDate(eColumn.CurClaimId, newOut.TransactionId, eColumn.PaymentDate.Date, transaction) && this._isSaveLog)
             {
                 // Старое требование.
-                oldClaim = this._da.GetCreditorClaimById(eColumn.CurClaimId, transaction);
+                oldClaim = this._da.GetCreditorClaim(eColumn.CurClaimId, transaction);
 
                 // Новое требование
                 newClaim = new DataCreditorClaim();
@@ -398,12 +398,12 @@ namespace DataAccess
                 }
             }
 
-            var outcomeIds = this._da.GetCreditorClaimHistoryClaimByAccountTransaction(eColumn.ConnectedOutcomeId, transaction);
+            var outcomeIds = this._da.GetHistoryIdsByOutcome(eColumn.ConnectedOutcomeId, transaction);
             // The payment date of the claim history is moved only when exactly one history row is
             // linked to this expense.
             if (outcomeIds.Count() == 1)
             {
-                this._da.UpdateCreditorClaimHistoryPaymentDate(outcomeIds.First(), eColumn.PaymentDate.Date, transaction);
+                this._da.UpdateHistoryDatePaid(outcomeIds.First(), eColumn.PaymentDate.Date, transaction);
             }
         }
 
@@ -440,7 +440,7 @@ namespace DataAccess
             }
 
             // Старый расход.
-            var old = this._da.GetAccountTransactionById(eColumn.ConnectedOutcomeId, transaction);
+            var old = this._da.GetAccountTransaction(eColumn.ConnectedOutcomeId, transaction);
 
             // Новый расход.
             var @new = old.Clone();
@@ -449,7 +449,7 @@ namespace DataAccess
             // the part moved to the new expense inserted above.
             @new.Amount += eColumn.Sum;
 
-            this._da.UpdateAccountTransaction(@new.Amount, @new.TransactionId, transaction);
+            this._da.UpdateTransactionAmount(@new.Amount, @new.TransactionId, transaction);
 
             if (this._isSaveLog)
             {
@@ -466,7 +466,7 @@ namespace DataAccess
             // Редактируем связанное текушее требование.
             if (old.CurClaimId.HasValue) // Иначе порожденный расход - не трогаем.
             {
-                var oldHists = this._da.GetCreditorClaimHistoryByAccountTransaction(old.TransactionId, transaction);
+                var oldHists = this._da.GetHistoriesByOutcome(old.TransactionId, transaction);
                 // The history is split only when exactly one history row points to the old
                 // expense.
                 if (oldHists.Count() == 1)
@@ -483,10 +483,10 @@ namespace DataAccess
                     // SumRest 0 and a row sum of -100 give SumPaid 400 and SumRest 400, so the
                     // arithmetic depends on the sign of the row sum.
                     oldHist.SumRest += oldHist.SumPaid;
-                    this._da.UpdateCreditorClaimHistoryById(oldHist.SumPaid, oldHist.SumRest, oldHist.HistId, transaction);
+                    this._da.UpdateHistorySums(oldHist.SumPaid, oldHist.SumRest, oldHist.HistId, transaction);
 
                     // The claim's rest is recomputed from its history after the old row changes.
-                    this._da.UpdateCreditorClaimSumRestById(oldHist.ClaimId, transaction);
+                    this._da.ClearClaimTransactionId(oldHist.ClaimId, transaction);
                 }
             }
         }
@@ -499,11 +499,11 @@ namespace DataAccess
         /// <param name="transaction">Транзакция.</param>
         private void CreateCurClaimPayment(BankStatementRow eColumn, BankAccountInfo cite, IDbTransaction transaction)
         {
-            var claim = this._da.GetCreditorClaimById(eColumn.CurClaimId, transaction);
+            var claim = this._da.GetCreditorClaim(eColumn.CurClaimId, transaction);
             // The payment is created only if the claim sum, less recorded payments and this row,
             // stays zero or more; for example 1000 - 700 - 300 = 0 passes, while 1000 - 700 - 400
             // fails and only logs a warning.
-            decimal payments = this._da.GetReliablePaymentByClaim(eColumn.CurClaimId, transaction);
+            decimal payments = this._da.GetPaidSumByClaim(eColumn.CurClaimId, transaction);
             if (claim.ClaimSum - payments - eColumn.Sum >= 0)
             {
                 var outcome = CreateAccountTransactionEntity(eColumn, cite);
@@ -1187,7 +1187,7 @@ namespace DataAccess
         /// <returns>Номер в системе.</returns>
         private int GetManprocQueue(int moveSortCore, IDbTransaction transaction)
         {
-            return this._da.GetManprocQueue(this._manprocId, moveSortCore, transaction);
+            return this._da.GetLastClaimNumber(this._manprocId, moveSortCore, transaction);
         }
     }
 }

@@ -2,7 +2,6 @@ using System;
 using System.Data;
 using System.Collections.Generic;
 using System.Text;
-using GARTARO.Model;
 
 namespace DebtorAccounts
 {

@@ -1,6 +1,7 @@
 namespace App.DataExchange
 {
     using App.Contacts;
+    using ClaimInfo = App.Contacts.ClaimInfo;
     using OBVEVO.Data;
     using GARTARO.Data.CS.ImportBankStatement.Model;
     using GARTARO.Domain;
@@ -672,7 +673,7 @@ namespace App.DataExchange
                     row.sex = false;
                     bool flag = false;
                     bool ignoreGender = false;
-                    if (StringUtils.CheckGenderByLastName(row.lastname, out flag, out ignoreGender))
+                    if (StringUtils.CheckGenderByLastName(row.lastname, ref flag, ref ignoreGender))
                     {
                         row.sex = flag;
                     }
@@ -779,7 +780,7 @@ namespace App.DataExchange
                 int accountType = 0;
                 if (!row.Isdeptor_account_idNull())
                 {
-                    accountType = row.account_type;
+                    accountType = (int)row.account_type;
                 }
                 // The accounting account is looked up by reading the procedure's accounts again
                 // for each debtor account.
@@ -870,7 +871,7 @@ namespace App.DataExchange
             }
             AccountingGroupsEnum enum2 = this.GetAccountingGroup(accountType);
             AccountDS.AccountRow row = null;
-            if (enum2 != AccountingGroupsEnum.Unknown)
+            if (enum2 != AccountingGroupsEnum.NotDefined)
             {
                 row = this.FindAccountByGroup(ds, enum2);
             }
@@ -911,16 +912,16 @@ namespace App.DataExchange
             switch (accountType)
             {
                 case AccountTypeEnum.Primary:
-                    return AccountingGroupsEnum.CurrentAccount;
+                    return AccountingGroupsEnum.DebtorsFounds;
 
                 case AccountTypeEnum.Mortgage:
-                    return AccountingGroupsEnum.MortgageAccount;
+                    return AccountingGroupsEnum.Mortgage;
 
                 case AccountTypeEnum.Makings:
-                    return AccountingGroupsEnum.Deposit;
+                    return AccountingGroupsEnum.Makings;
             }
             // WithoutAppointment and any other value have no group.
-            return AccountingGroupsEnum.Unknown;
+            return AccountingGroupsEnum.NotDefined;
         }
 
         public string GetStatementSummary()

@@ -6,27 +6,27 @@ namespace App.DebtorContacts
     /// Values are fixed at construction: pale background shades paired with darker text shades of
     /// the same named colour.
     /// </summary>
-    class ColorScheme
+    class OperationDescribeModel
     {
-        public Color BackgroundColor;
+        public Color Color;
         public Color ForegroundColor;
-        public string Description;
+        public string Text;
 
-        public ColorScheme(BuildingData.PrimaryColor color, BuildingData.ChartColor foreColor, string description)
+        public OperationDescribeModel(BuildingData.PrimaryColor color, BuildingData.ChartColor foreColor, string description)
         {
-            this.BackgroundColor = GetColor(color);
+            this.Color = GetColor(color);
             this.ForegroundColor = GetForeColor(foreColor);
-            this.Description = description;
+            this.Text = description;
         }
 
-        public ColorScheme(BuildingData.PrimaryColor color, string description)
+        public OperationDescribeModel(BuildingData.PrimaryColor color, string description)
         {
-            this.BackgroundColor = GetColor(color);
+            this.Color = GetColor(color);
             // The cast keeps the underlying integer, not the name, so this relies on both enums
             // numbering their members alike; a value with no ChartColor case gives Color.Empty.
             BuildingData.ChartColor UIFboreColor=(BuildingData.ChartColor) color;
             this.ForegroundColor = GetForeColor(UIFboreColor);
-            this.Description = description;
+            this.Text = description;
         }
 
         Color GetColor(BuildingData.PrimaryColor columncommitment_id)

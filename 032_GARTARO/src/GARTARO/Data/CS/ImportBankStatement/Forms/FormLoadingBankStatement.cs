@@ -17,6 +17,7 @@ using App.Procedures;
 using GARTARO.Data.CS.ImportBankStatement.Model;
 using DataAccess;
 using Control = System.Windows.Forms.Control;
+using Action = System.Action;
 
 namespace GARTARO.Data.CS.ImportBankStatement.Forms
 {

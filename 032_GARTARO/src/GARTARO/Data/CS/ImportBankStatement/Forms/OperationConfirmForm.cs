@@ -208,7 +208,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
             {
                 // The FirstOrDefault result is dereferenced, so the linked id must be among the
                 // loaded items.
-                AccountTransaction connectedClaim = operationFormModel.LoadTransactionItems().FirstOrDefault(x => x.AccountTransactionId == operation.ConnectedOutcomeId);
+                AccountCreation.AccountTransaction connectedClaim = operationFormModel.LoadTransactionItems().FirstOrDefault(x => x.AccountTransactionId == operation.ConnectedOutcomeId);
                 operation.ConnectedSumInDB = connectedClaim.Sum;
             }
             else

@@ -5,7 +5,6 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
     using System.Drawing;
     using System.Linq;
     using System.Windows.Forms;
-    using DataSet;
     using OBVEVO.UIBase.Lookup;
     using OBVEVO.UIBase.Lookup.ListLookup;
     using App.Contacts;
@@ -141,7 +140,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
 
             // Установка доступных категорий расходов.
             cmbCategory.Items.AddRange(_controller.GetExpenseCodes().ToArray());
-            ucSubCategory.Init(LFilters.CategoriesDebits, false);
+            ucSubCategory.Init(LFilters.CategoriesDebits, false, string.Empty, new string[0]);
             // The label is created here but added to gbOperationDetails only when the ignore
             // reason is shown, in place of tblDetails.
             _lblIgnoreText = new Label()
