@@ -1945,3 +1945,7 @@ ALTER TABLE Logs RENAME COLUMN log_id TO logs_id;
 ALTER TABLE Logs RENAME COLUMN user_id TO author;
 ALTER TABLE Logs RENAME COLUMN table_name TO name_table;
 ALTER TABLE Logs RENAME COLUMN record_id TO id_record;
+-- The work group every procedure and user starts in (ProjectGroupController's group 1; a new user's initial
+-- roles are an employee's in it, no access elsewhere).
+INSERT INTO ProjectGroup (project_group_id, title) VALUES (1, 'Общая рабочая группа');
+SELECT setval(pg_get_serial_sequence('projectgroup', 'project_group_id'), 1);

@@ -373,11 +373,11 @@ Partial Public Class RoleDS
         
         Public Property title() As String
             Get
-                Try 
+                If Me.IstitleNull Then
+                    Return String.Empty
+                Else
                     Return CType(Me(Me.tableRole.titleColumn),String)
-                Catch e As System.InvalidCastException
-                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
-                End Try
+                End If
             End Get
             Set
                 Me(Me.tableRole.titleColumn) = value
@@ -386,11 +386,11 @@ Partial Public Class RoleDS
         
         Public Property description() As String
             Get
-                Try 
+                If Me.IsdescriptionNull Then
+                    Return String.Empty
+                Else
                     Return CType(Me(Me.tableRole.descriptionColumn),String)
-                Catch e As System.InvalidCastException
-                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
-                End Try
+                End If
             End Get
             Set
                 Me(Me.tableRole.descriptionColumn) = value
