@@ -64,9 +64,9 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
             radAddOperation.Checked = action == OperationActions.AddNewOperation && radAddOperation.Enabled;
             radIgnoreOperation.Checked = !radAddOperation.Checked;
 
-            radAddOperation.CheckedChanged += (s, e) => Validate();
-            cmbCategory.SelectedIndexChanged += (s, e) => Validate();
-            Validate();
+            radAddOperation.CheckedChanged += (s, e) => UpdateValidity();
+            cmbCategory.SelectedIndexChanged += (s, e) => UpdateValidity();
+            UpdateValidity();
         }
 
         public bool IsValid
@@ -82,7 +82,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
         public event EventHandler<EventArgs> ValidationChanged = (sender, e) => { };
 
         /// <summary>An income is registered with its source; an ignored one needs nothing.</summary>
-        private new void Validate()
+        private void UpdateValidity()
         {
             cmbCategory.Enabled = radAddOperation.Checked;
             IsValid = !radAddOperation.Checked || !string.IsNullOrEmpty(cmbCategory.Text);
