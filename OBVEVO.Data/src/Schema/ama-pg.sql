@@ -1944,3 +1944,34 @@ CREATE VIEW Creditor AS
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS finanaliz_results text;
 -- mrd032: the list of documents attached to the manager's report (legal entities; JSON list written by its form, read by the report).
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS attached_report_docs text;
+-- ds6
+-- Project groups and the users' roles in them (032 ProjectGroupDao, RoleDao, ProjectGroupUserRoleDao): a new group's
+-- id is read back with lastval(); the roles' ids are their access levels (096 CommandUserRole: 1 superuser ... 5 no access).
+CREATE TABLE ProjectGroup (
+    project_group_id serial PRIMARY KEY,
+    title text,
+    description text
+);
+CREATE TABLE Role (
+    role_id integer PRIMARY KEY,
+    access_level integer,
+    title text,
+    description text
+);
+INSERT INTO Role (role_id, access_level, title) VALUES
+    (1, 1, 'Суперпользователь'), (2, 2, 'Руководитель'), (3, 3, 'Сотрудник'), (4, 4, 'Гость'), (5, 5, 'Нет доступа');
+-- Whether a user is told of his tasks is a flag (032 UserDao, 004 UserDAO read it as one).
+ALTER TABLE UserList ALTER COLUMN notify_about_task TYPE boolean USING notify_about_task::boolean;
+-- The courts' register revision and case-number prefix, kept on their Contact rows (032 CourtContactDao).
+ALTER TABLE Contact ADD COLUMN IF NOT EXISTS revision bigint;
+ALTER TABLE Contact ADD COLUMN IF NOT EXISTS number_prefix varchar(255);
+-- The journal's key, author, record and table columns carry the names the given SQL writes (069 ActionLogDAO,
+-- 032 BankStatementDao and CreditorDataAccess).
+ALTER TABLE Logs RENAME COLUMN log_id TO logs_id;
+ALTER TABLE Logs RENAME COLUMN user_id TO author;
+ALTER TABLE Logs RENAME COLUMN table_name TO name_table;
+ALTER TABLE Logs RENAME COLUMN record_id TO id_record;
+-- The work group every procedure and user starts in (ProjectGroupController's group 1; a new user's initial
+-- roles are an employee's in it, no access elsewhere).
+INSERT INTO ProjectGroup (project_group_id, title) VALUES (1, 'Общая рабочая группа');
+SELECT setval(pg_get_serial_sequence('projectgroup', 'project_group_id'), 1);

@@ -643,6 +643,8 @@ namespace Interop.Datamart
         ManagCreationLetterAccountRequestClosing,
         ManagCreationLetterAccountRequestClosingUnkownFin,
         ManagCreationLetterAccountRequestClosingUnkownFinFSO,
-        ManagCreationLetterAccountRequestUnkownBA
+        ManagCreationLetterAccountRequestUnkownBA,
+        // 032 court directory sync: the courts updated from the register
+        SPR_COURT_UPDATE
     }
 }

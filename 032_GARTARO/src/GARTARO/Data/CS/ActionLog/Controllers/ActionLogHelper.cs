@@ -20,6 +20,7 @@ using OBVEVO.Common.CS.DataMap;
 using GARTARO.Domain.DebtorDebt;
 using GARTARO.Data.CS.ImportBankStatement.Model;
 using BankStatementImport;
+using AccountTypeEnum = OBVEVO.Data.DBCommon.AccountTypeEnum;
 
 namespace GARTARO.Data.CS.ActionLog.Controllers
 {
