@@ -184,51 +184,19 @@ Partial Module DBCommon
         ''' </summary>
         DEPOSITFINANCIAL = 85
         DEPOSITSECURITIES = 86
-        ' fns102: the groups the FNS export (102) names; their description is the group's name.
-        <CodeAndDescription("Внеоборотные_Нематериальные_активы", "Внеоборотные Нематериальные активы")>
-        Внеоборотные_Нематериальные_активы = 101
-        <CodeAndDescription("Внеоборотные_Основные_средства", "Внеоборотные Основные средства")>
-        Внеоборотные_Основные_средства = 102
+        ''' <summary>
+        ''' The groups the FNS export (102) names that no other member stands for: non-current stock,
+        ''' property rights, deferred tax assets and rights of claim (kept apart from the receivables);
+        ''' no system row stands for them in the schema.
+        ''' </summary>
         <CodeAndDescription("Внеоборотные_ТМЦ", "Внеоборотные ТМЦ")>
-        Внеоборотные_ТМЦ = 103
-        <CodeAndDescription("Внеоборотные_Финансовые_вложения", "Внеоборотные Финансовые вложения")>
-        Внеоборотные_Финансовые_вложения = 104
-        <CodeAndDescription("Дебиторская_задолженность", "Дебиторская задолженность")>
-        Дебиторская_задолженность = 105
-        <CodeAndDescription("Денежные_средства", "Денежные средства")>
-        Денежные_средства = 106
-        <CodeAndDescription("Долевое_участие", "Долевое участие")>
-        Долевое_участие = 107
+        Внеоборотные_ТМЦ = 87
         <CodeAndDescription("Имущественные_права", "Имущественные права")>
-        Имущественные_права = 108
-        <CodeAndDescription("Иное_имущество", "Иное имущество")>
-        Иное_имущество = 109
-        <CodeAndDescription("Недвижимое_имущество", "Недвижимое имущество")>
-        Недвижимое_имущество = 110
-        <CodeAndDescription("Нематериальные_активы", "Нематериальные активы")>
-        Нематериальные_активы = 111
-        <CodeAndDescription("Оборотные_Дебиторская_задолженность", "Оборотные Дебиторская задолженность")>
-        Оборотные_Дебиторская_задолженность = 112
-        <CodeAndDescription("Оборотные_Денежные_средства", "Оборотные Денежные средства")>
-        Оборотные_Денежные_средства = 113
-        <CodeAndDescription("Оборотные_НДС", "Оборотные НДС")>
-        Оборотные_НДС = 114
-        <CodeAndDescription("Оборотные_ТМЦ", "Оборотные ТМЦ")>
-        Оборотные_ТМЦ = 115
+        Имущественные_права = 88
         <CodeAndDescription("Отложенные_налоговые_активы", "Отложенные налоговые активы")>
-        Отложенные_налоговые_активы = 116
+        Отложенные_налоговые_активы = 89
         <CodeAndDescription("Права__требования", "Права требования")>
-        Права__требования = 117
-        <CodeAndDescription("Прочие_активы", "Прочие активы")>
-        Прочие_активы = 118
-        <CodeAndDescription("Прочие_оборотные_активы", "Прочие оборотные активы")>
-        Прочие_оборотные_активы = 119
-        <CodeAndDescription("Товарно_материальные_ценности", "Товарно-материальные ценности")>
-        Товарно_материальные_ценности = 120
-        <CodeAndDescription("Транспортные_средства", "Транспортные средства")>
-        Транспортные_средства = 121
-        <CodeAndDescription("Ценные_бумаги", "Ценные бумаги")>
-        Ценные_бумаги = 122
+        Права__требования = 90
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
@@ -249,23 +217,15 @@ Partial Module DBCommon
         Receivables = 7
         <CodeAndDescription("MeansOfIndividualization", "Исключительные права на результаты интеллектуальной деятельности и приравненные к ним средства индивидуализации"), EnumGuid("{0000001D-0000-0000-0000-000000000000}")>
         MeansOfIndividualization = 8
-        ' fns102: the groups the FNS export (102) names; their description is the group's name.
-        <CodeAndDescription("Долевое_участие", "Долевое участие")>
-        Долевое_участие = 101
-        <CodeAndDescription("Здания_и_сооружения", "Здания и сооружения")>
-        Здания_и_сооружения = 102
-        <CodeAndDescription("Имущественные_права", "Имущественные права")>
-        Имущественные_права = 103
-        <CodeAndDescription("Незавершенное_строительство", "Незавершенное строительство")>
-        Незавершенное_строительство = 104
-        <CodeAndDescription("Нематериальные_активы", "Нематериальные активы")>
-        Нематериальные_активы = 105
-        <CodeAndDescription("Права__требования", "Права требования")>
-        Права__требования = 106
-        <CodeAndDescription("Ценные_бумаги", "Ценные бумаги")>
-        Ценные_бумаги = 107
-        <CodeAndDescription("Цифровые_активы", "Цифровые активы")>
-        Цифровые_активы = 108
+        ''' <summary>
+        ''' The citizen's securities under the title the property reports give them (117 and 032
+        ''' PersonalPropertyData rename OtherSecurities), and the digital assets the FNS export (102)
+        ''' names; no system row stands for them in the schema, and their ids lie beyond both enums'.
+        ''' </summary>
+        <CodeAndDescription("Ценные_бумаги", "Ценные бумаги"), EnumGuid("{00000065-0000-0000-0000-000000000000}")>
+        Ценные_бумаги = 9
+        <CodeAndDescription("Цифровые_активы", "Цифровые активы"), EnumGuid("{00000066-0000-0000-0000-000000000000}")>
+        Цифровые_активы = 10
     End Enum
 
 End Module

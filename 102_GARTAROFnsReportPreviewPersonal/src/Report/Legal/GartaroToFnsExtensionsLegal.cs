@@ -337,7 +337,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Legal
                         // of the known descriptions. Matching is exact and case-sensitive.
                         asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item17;
 
-                        if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Недвижимое_имущество).Equals(item.Наименование))
+                        if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.RealEstate).Equals(item.Наименование))
                         {
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item1;
                         }
@@ -345,35 +345,35 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Legal
                         {
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item6;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Нематериальные_активы).Equals(item.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.IntangibleAssets).Equals(item.Наименование))
                         {
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item15;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Иное_имущество).Equals(item.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Others).Equals(item.Наименование))
                         {
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item3;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Дебиторская_задолженность).Equals(item.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.DeptorsDebt).Equals(item.Наименование))
                         {
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item4;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Товарно_материальные_ценности).Equals(item.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Resources).Equals(item.Наименование))
                         {
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item5;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Транспортные_средства).Equals(item.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Transport).Equals(item.Наименование))
                         {
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item7;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Долевое_участие).Equals(item.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.Shares).Equals(item.Наименование))
                         {
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item8;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Денежные_средства).Equals(item.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.CashAssets).Equals(item.Наименование))
                         {
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item9;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Ценные_бумаги).Equals(item.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.OtherSecurities).Equals(item.Наименование))
                         {
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item10;
                         }
@@ -426,7 +426,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Legal
 
                     // категория
                     asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item17;
-                    if (CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.Здания_и_сооружения).Equals(item.Наименование))
+                    if (CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.ImmovableProperty).Equals(item.Наименование))
                     {
                         asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item11;
                         // Inside buildings and structures, the land-plot subgroup is reported as
@@ -436,15 +436,15 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Legal
                             asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item13;
                         }
                     }
-                    else if (CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.Нематериальные_активы).Equals(item.Наименование))
+                    else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.IntangibleAssets).Equals(item.Наименование))
                     {
                         asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item12;
                     }
-                    else if (CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.Долевое_участие).Equals(item.Наименование))
+                    else if (CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.Shares).Equals(item.Наименование))
                     {
                         asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item3;
                     }
-                    else if (CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.Права__требования).Equals(item.Наименование))
+                    else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Права__требования).Equals(item.Наименование))
                     {
                         asset.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item6;
                     }

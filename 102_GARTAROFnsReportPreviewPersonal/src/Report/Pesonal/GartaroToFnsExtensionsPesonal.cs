@@ -311,31 +311,31 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
 
                         // The group is matched by exact equality with the description of the enum
                         // member. A renamed group falls through to Item17.
-                        if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Оборотные_ТМЦ).Equals(root.Наименование))
+                        if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Resources).Equals(root.Наименование))
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item1;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Оборотные_Денежные_средства).Equals(root.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.CashAssets).Equals(root.Наименование))
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item6;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Оборотные_Дебиторская_задолженность).Equals(root.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.DeptorsDebt).Equals(root.Наименование))
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item15;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Внеоборотные_Нематериальные_активы).Equals(root.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.IntangibleAssets).Equals(root.Наименование))
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item3;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Внеоборотные_Основные_средства).Equals(root.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.OS).Equals(root.Наименование))
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item4;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Внеоборотные_Финансовые_вложения).Equals(root.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.LongInvestments).Equals(root.Наименование))
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item5;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Прочие_активы).Equals(root.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.ExtrafloatingOthers).Equals(root.Наименование))
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item7;
                         }
@@ -343,7 +343,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item8;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Прочие_оборотные_активы).Equals(root.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.FloatingOthers).Equals(root.Наименование))
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item9;
                         }
@@ -351,7 +351,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item10;
                         }
-                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Оборотные_НДС).Equals(root.Наименование))
+                        else if (CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.NDS).Equals(root.Наименование))
                         {
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item16;
                         }
@@ -417,7 +417,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
                             item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item13;
                         }
                     }
-                    else if (root.Наименование.Contains(CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.Незавершенное_строительство)))
+                    else if (root.Наименование.Contains(CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.IncomplConstr)))
                     {
                         item.ВидИмущ = ФайлДокументОтчетАУСвИнвИмущВидИмущ.Item12;
                     }
@@ -433,7 +433,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
                     {
                         //FNS не реализовали
                     }
-                    else if (root.Наименование.Contains(CodeAndDescriptionAttribute.GetDescription(SystemPersonalItemGroups.Имущественные_права)))
+                    else if (root.Наименование.Contains(CodeAndDescriptionAttribute.GetDescription(SystemItemGroups.Имущественные_права)))
                     {
                         //FNS не реализовали
                     }
