@@ -242,7 +242,7 @@ Partial Public Class MailOutPropsForm
     ''' </summary>
     Private Sub SelectTypeRequest(ByVal typeReply As Integer)
         Select Case typeReply
-            Case RequestTypeEnum.ContractorClaimReview
+            Case RequestTypeEnum.RequestBeIncludedInRCC
                 comboTypeRequest.SelectedValue = typeReply
             Case Else
         End Select
@@ -997,7 +997,7 @@ Partial Public Class MailOutPropsForm
         ResetMailInTextBoxes(sender, e)
 
         'при ответе на требование кредитора предлагаем отметить направление возражения
-        If comboTypeRequest.SelectedValue = RequestTypeEnum.ContractorClaimReview AndAlso mb_ContunueToFill Then
+        If comboTypeRequest.SelectedValue = RequestTypeEnum.RequestBeIncludedInRCC AndAlso mb_ContunueToFill Then
             Dim mailin = mo_MailInDO.MailIn.FirstOrDefault(Function(row) row.mail_id = mo_MailOutRow.reply_id)
             If Not mailin Is Nothing AndAlso Not mailin.Isclaim_idNull Then
                 Dim creditorClaim = CreditorClaimBO.GetById(mailin.claim_id, Nothing)

@@ -800,7 +800,7 @@ Public Class MailOutForm
         Dim mailInRow As MailDS.MailInRow
         Dim creditorClaim As CreditorRegistryDS.CreditorClaimRow
 
-        If comboTypeRequest.SelectedValue = RequestTypeEnum.ObjectionToClaim AndAlso _isReply Then
+        If comboTypeRequest.SelectedValue = RequestTypeEnum.RequestBeIncludedInRCC AndAlso _isReply Then
             mailInRow = _mail_outDS.MailIn.FirstOrDefault(Function(r) r.mail_id = _envelope.reply_id)
 
             If mailInRow IsNot Nothing AndAlso Not mailInRow.Isclaim_idNull Then

@@ -1,7 +1,8 @@
 namespace OBVEVO.Domain.PacketRequest
 {
 	/// <summary>
-	/// Every value is explicit and they run 0 to 35 without gaps. The next free number is 36.
+	/// Every value is explicit; 0 to 35 run without gaps. The calendar works' request kinds follow from 62,
+	/// after the numbers DBCommon.RequestTypeEnum gives the forms' own kinds in the same MailOut.type_request.
 	/// </summary>
 	public enum RequestTypeEnum
 	{
@@ -40,6 +41,13 @@ namespace OBVEVO.Domain.PacketRequest
 		PetitionToCourt = 32,
 		SFR = 33,
 		RequestBeIncludedInRCC = 34,
-		EGRN_FULL = 35
+		EGRN_FULL = 35,
+		SB = 62,
+		Egrip = 63,
+		Rosniidm = 64,
+		ZhilisheFL = 65,
+		Kommersant = 66,
+		ReqForma1 = 67,
+		Snils = 68
 	}
 }
