@@ -20,6 +20,10 @@ Public Enum ActionTypes
     ''' In popup menus, a Mark action whose ImageName starts with "#" gets a drawn circle.
     ''' </summary>
     Mark
+    ''' <summary>
+    ''' A task-panel item that runs without first activating its group (132 CommandTask/CommandMenuItem).
+    ''' </summary>
+    Acces
 End Enum
 
 Public Interface IController
