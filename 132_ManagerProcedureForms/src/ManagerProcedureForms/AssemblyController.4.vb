@@ -337,7 +337,7 @@ Namespace ManagerProcedureForms
         Public Function SelectInitiators() As String
             Dim lookupSettings As New OBVEVO.UIBase.Lookup.LookupSettings("Выбор кредитора",
                                                                            New OBVEVO.UIBase.Lookup.LookupFilter() {OBVEVO.UIBase.Lookup.LFilters.Creditors},
-                                                                           OBVEVO.UIBase.Lookup.TypeLookup.Standart)
+                                                                           OBVEVO.UIBase.Lookup.TypeLookup.Lookup)
             Dim lookupForm As New OBVEVO.UIBase.Lookup.StandartLookup.FormLookup(lookupSettings)
             ' Cancelling returns an empty string rather than "[]", so the page tells "no selection
             ' made" apart from an empty result.
@@ -352,7 +352,7 @@ Namespace ManagerProcedureForms
         Public Sub CheckRosreestrField()
             ' The warning applies only to new-meeting and old-participant assemblies. Once the
             ' user ticks "don't show again", it is skipped until that setting is cleared.
-            If Me.AssemblyType = OBVEVO.Data.BO.AssemblyType.NewMeeting OrElse Me.AssemblyType = OBVEVO.Data.BO.AssemblyType.OldParticipant Then
+            If Me.AssemblyType = OBVEVO.Data.BO.AssemblyType.Creditors OrElse Me.AssemblyType = OBVEVO.Data.BO.AssemblyType.BuilderCreditors Then
                 If Not Settings.Instance.DoNotShowNotFoundRosreestrForNewMeeting Then
                     Dim procedureData = ManagerProcedureBO.GetByManProcId(Me.AMAState.ManProcId)
                     If procedureData.ManagerProcedure.FirstOrDefault().Isrosreestr_idNull Then

@@ -181,9 +181,9 @@ Partial Public Class AssemblyController
         ' These four types count as absentee when the kind is "заочное" or "электронное". All
         ' other types are always saved as not absentee.
         If AssemblyType = AssemblyType.FarmAssembly _
-           OrElse AssemblyType = AssemblyType.BankruptAssembly _
+           OrElse AssemblyType = AssemblyType.Creditors _
            OrElse AssemblyType = AssemblyType.SroAssembly _
-           OrElse AssemblyType = AssemblyType.CreditorCommittee Then
+           OrElse AssemblyType = AssemblyType.Committee Then
             If assembly.MeetingKind = "заочное" OrElse assembly.MeetingKind = "электронное" Then
                 currentAssembly.IsAbsentee = True
             Else
@@ -331,7 +331,7 @@ Partial Public Class AssemblyController
 
         ' A committee gets its members from earlier assemblies. For it only the absentee flag is
         ' set; the absentee parameters column is not filled.
-        If AssemblyType = AssemblyType.CreditorCommittee Then
+        If AssemblyType = AssemblyType.Committee Then
             _log.WarnFormat("AssemblyController внутри CreateNewAssembly - получаем данные о составе комитета кредиторов")
             assembly.CommCreditorMembers = GetCommCreditorsFromAssemblies(AMAState.ManProcId, assembly)
             _log.WarnFormat("AssemblyController внутри CreateNewAssembly - получили данные о составе комитета кредиторов")
@@ -347,7 +347,7 @@ Partial Public Class AssemblyController
             ' At creation only "заочное" makes these three types absentee. Any other type is reset
             ' to not absentee, overriding the flag set just above.
             If AssemblyType = AssemblyType.FarmAssembly _
-               OrElse AssemblyType = AssemblyType.BankruptAssembly _
+               OrElse AssemblyType = AssemblyType.Creditors _
                OrElse AssemblyType = AssemblyType.SroAssembly Then
                 If assembly.MeetingKind = "заочное" Then
                     newAssembly.IsAbsentee = True
@@ -389,14 +389,14 @@ Partial Public Class AssemblyController
             _log.WarnFormat("AssemblyController внутри CreateNewAssembly - начали отправку статистики")
             Dim googleAnalytics As New GoogleAnalytics()
             Dim sectionName As String = "Собрание кредиторов"
-            If AssemblyType = AssemblyType.CreditorCommittee Then
+            If AssemblyType = AssemblyType.Committee Then
                 sectionName = "Комитет кредиторов"
             End If
             Dim actionName As String = "Click"
             Dim label As String = String.Empty
             ' Example: a bankrupt assembly of kind "заочное" in a procedure for a physical person
             ' gives the label "заочное-ФЛ". Any other kind gives "очное-ЮЛ" or "очное-ФЛ".
-            If AssemblyType = AssemblyType.BankruptAssembly Then
+            If AssemblyType = AssemblyType.Creditors Then
                 If assembly.MeetingKind = "заочное" Then
                     label = "заочное"
                     If DBCommon.ProcedureForPhysical(AMAState.ProcedureID) Then
@@ -417,7 +417,7 @@ Partial Public Class AssemblyController
             Else
                 ' Committees use the product release as the label and choose the action by kind.
                 ' Other assembly types send no analytics.
-                If AssemblyType = AssemblyType.CreditorCommittee Then
+                If AssemblyType = AssemblyType.Committee Then
                     label = AppInfo.ProductRelease
                     If assembly.MeetingKind = "электронное" Then
                         actionName = "Cоздание электронного КК"
@@ -481,7 +481,7 @@ Partial Public Class AssemblyController
     End Sub
 
     Private Function IsManagerReportProcedure(procedureType As System.Guid) As Boolean
-        If AssemblyType <> AssemblyType.BankruptAssembly Then Return False
+        If AssemblyType <> AssemblyType.Creditors Then Return False
         Dim arbitresProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
         Dim repairProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
         Dim realizeProcedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)

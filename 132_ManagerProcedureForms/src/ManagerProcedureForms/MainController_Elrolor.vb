@@ -54,7 +54,7 @@ Partial Public Class MainController
         ' The meeting is looked up under BuilderCreditorAssembly when the debtor is a builder,
         ' otherwise under CreditorAssembly. SendCreditorMeetingResult makes the same choice, and
         ' the two must stay in step.
-        Dim documentDS = BO.AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, IIf(BO.DeptorBO.IsBuilder(Me.AMAState.DebtorID, Nothing), BO.AssemblyType.BuilderCreditorAssembly, BO.AssemblyType.CreditorAssembly))
+        Dim documentDS = BO.AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, IIf(BO.DeptorBO.IsBuilder(Me.AMAState.DebtorID, Nothing), BO.AssemblyType.BuilderCreditors, BO.AssemblyType.Creditors))
 
         ' A missing dataset and a dataset with no assembly rows are treated alike. The call ends
         ' without recording statistics.
@@ -254,7 +254,7 @@ Partial Public Class MainController
 
         ' Must pick the same assembly type as SendCreditorMeetingMessage, or the result would be
         ' looked up under a different meeting.
-        Dim meeting = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, IIf(BO.DeptorBO.IsBuilder(Me.AMAState.DebtorID, Nothing), BO.AssemblyType.BuilderCreditorAssembly, BO.AssemblyType.CreditorAssembly))
+        Dim meeting = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, IIf(BO.DeptorBO.IsBuilder(Me.AMAState.DebtorID, Nothing), BO.AssemblyType.BuilderCreditors, BO.AssemblyType.Creditors))
 
         If meeting Is Nothing OrElse Not meeting.Assembly.Any Then
             Alert.Info(Me.AMAState.MainForm, "В систему не внесены данные о текущем собрании кредиторов")
@@ -286,7 +286,7 @@ Partial Public Class MainController
             Exit Sub
         End If
 
-        Dim meeting As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.CommitteeAssembly)
+        Dim meeting As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.Committee)
 
         If Not meeting Is Nothing AndAlso meeting.Assembly.Any Then
             Dim meetingAdapter = New CreditorMeeting.AssemblyAdapter(meeting)
@@ -320,7 +320,7 @@ Partial Public Class MainController
             Exit Sub
         End If
 
-        Dim documentDS As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.CommitteeAssembly)
+        Dim documentDS As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.Committee)
 
         If documentDS Is Nothing OrElse Not documentDS.Assembly.Any() Then
             Alert.Info(Me.AMAState.MainForm, "В систему не внесены данные о текущем заседании комитета кредиторов")
@@ -344,7 +344,7 @@ Partial Public Class MainController
             Exit Sub
         End If
 
-        Dim documentDS As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.WorkerAssembly)
+        Dim documentDS As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.Workers)
 
         If documentDS Is Nothing OrElse Not documentDS.Assembly.Any() Then
             Alert.Info(Me.AMAState.MainForm, "В систему не внесены данные о текущем собрании работников")
@@ -369,7 +369,7 @@ Partial Public Class MainController
             Exit Sub
         End If
 
-        Dim meeting As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.WorkerAssembly)
+        Dim meeting As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.Workers)
 
         If Not meeting Is Nothing AndAlso meeting.Assembly.Any Then
             Dim meetingAdapter = New CreditorMeeting.AssemblyAdapter(meeting)
@@ -400,7 +400,7 @@ Partial Public Class MainController
             Exit Sub
         End If
 
-        Dim documentDS As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.BuilderAssembly)
+        Dim documentDS As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.Builders)
 
         If documentDS Is Nothing OrElse Not documentDS.Assembly.Any() Then
             Alert.Info(Me.AMAState.MainForm, "В систему не внесены данные о текущем собрании участников строительства")
@@ -425,7 +425,7 @@ Partial Public Class MainController
             Exit Sub
         End If
 
-        Dim meeting As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.BuilderAssembly)
+        Dim meeting As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(Me.AMAState.ManProcId, BO.AssemblyType.Builders)
 
         If Not meeting Is Nothing AndAlso meeting.Assembly.Any Then
             Dim meetingAdapter = New CreditorMeeting.AssemblyAdapter(meeting)

@@ -599,7 +599,7 @@ Namespace ManagerProcedureForms
             ' is returned.
             If Not manProcDs.ManagerProcedure(0).Isassembly_dateNull Then
                 assemblyDate = manProcDs.ManagerProcedure(0).assembly_date
-            ElseIf Not manProcDs.ManagerProcedure(0).Isassembly_builder_dateNull And meetingType = BO.AssemblyType.Builder Then
+            ElseIf Not manProcDs.ManagerProcedure(0).Isassembly_builder_dateNull And meetingType = BO.AssemblyType.Builders Then
                 assemblyDate = manProcDs.ManagerProcedure(0).assembly_builder_date
             End If
             Logger.WarnFormat("AssemblyController закончили выполнение GetCurrentAssemblyDate")

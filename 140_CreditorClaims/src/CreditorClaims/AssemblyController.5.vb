@@ -213,7 +213,7 @@ Partial Public Class AssemblyController
     Public Function SelectCreditors() As String
         Dim result As String
 
-        Dim headSettings As New LookupSettings("Выбор кредитора", {LFilters.Creditors}, TypeLookup.Standart)
+        Dim headSettings As New LookupSettings("Выбор кредитора", {LFilters.Creditors}, TypeLookup.Lookup)
         Dim lookupForm As New StandartLookup.FormLookup(headSettings)
         Dim dr As DialogResult = lookupForm.ShowDialog()
         If dr = DialogResult.OK Then
@@ -230,7 +230,7 @@ Partial Public Class AssemblyController
     End Function
 
     Public Sub CheckRosreestrNotFilled()
-        If AssemblyType = BO.AssemblyType.Creditors OrElse AssemblyType = BO.AssemblyType.MemberCreditors Then
+        If AssemblyType = BO.AssemblyType.Creditors OrElse AssemblyType = BO.AssemblyType.BuilderCreditors Then
             ' The warning appears only for creditor and member-creditor meetings. It is skipped
             ' once the user has ticked "don't show again".
             If Not Settings.Instance.DoNotShowNotFoundRosreestrForNewMeeting AndAlso ManagerProcedureBO.GetByManProcId(AMAState.ManProcId).ManagerProcedure.FirstOrDefault().Isrosreestr_idNull Then

@@ -158,7 +158,7 @@ Public Class BuildingsController
             Dim lpath As String = IO.Path.GetTempFileName
             Dim lsw_ras As New IO.StreamWriter(lpath)
 
-            Dim m_assembly As AssemblyDS = BO.AssemblyBO.GetByManProcIDByType(AMAState.ManProcID, AssemblyType.Ответственность)
+            Dim m_assembly As AssemblyDS = BO.AssemblyBO.GetByManProcIDByType(AMAState.ManProcID, AssemblyType.Builders)
             Dim lguidList As List(Of Guid) = New List(Of Guid)
 
             ' Loaded once before the loop; only claims tied to an object are kept.

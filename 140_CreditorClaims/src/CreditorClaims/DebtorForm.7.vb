@@ -296,10 +296,10 @@ Namespace CreditorClaims
                         LoadDebtor2()
 
                         Dim ad As AssemblyDS
-                        ad = AssemblyBO.GetByManProcIDByType(_debtorId2, AssemblyType.Crediotrs)
+                        ad = AssemblyBO.GetByManProcIDByType(_debtorId2, AssemblyType.Creditors)
                         Dim assemblyRow As AssemblyDS.AssemblyRow
                         For Each assemblyRow In ad.Assembly
-                            assemblyRow.type = DBCommon.AssemblyType.Сreditors
+                            assemblyRow.type = AssemblyType.Creditors
                         Next
                         AssemblyBO.Update(ad)
 
@@ -318,10 +318,10 @@ Namespace CreditorClaims
 
                     Dim ad As AssemblyDS
 
-                    ad = AssemblyBO.GetByManProcIDByType(_debtorId2, AssemblyType.Builder)
+                    ad = AssemblyBO.GetByManProcIDByType(_debtorId2, AssemblyType.BuilderCreditors)
                     Dim assemblyRow As AssemblyDS.AssemblyRow
                     For Each assemblyRow In ad.Assembly
-                        assemblyRow.type = DBCommon.AssemblyType.Builder
+                        assemblyRow.type = AssemblyType.BuilderCreditors
                     Next
                     AssemblyBO.Update(ad)
 

@@ -169,7 +169,7 @@ Namespace CreditorClaims
 
                     ' РД and Н count and sum as of the first creditors' meeting, done or
                     ' incomplete. With no such meeting, both stay 0.
-                    Dim d1 As AssemblyDS = AssemblyBO.GetFirstDoneOrIncompleteAssembly(_manProcId, AssemblyType.FirstMeetingCreditors)
+                    Dim d1 As AssemblyDS = AssemblyBO.GetFirstDoneOrIncompleteAssembly(_manProcId, AssemblyType.Creditors)
                     Dim includedCount As Long = 0
                     Dim totalSumValue As Double = 0.0
                     If d1.Assembly.Count > 0 Then
@@ -186,7 +186,7 @@ Namespace CreditorClaims
                     Dim notificationCreditorsText As String
                     ' Looked up on every call, but stored only on first open.
                     notificationCreditorsText = GetActionStatusText(_creditorsMeetingNotifyId)
-                    Dim d2 As AssemblyDS = AssemblyBO.GetFirstDoneOrIncompleteAssembly(_manProcId, AssemblyType.FirstMeetingCreditors)
+                    Dim d2 As AssemblyDS = AssemblyBO.GetFirstDoneOrIncompleteAssembly(_manProcId, AssemblyType.Creditors)
                     Dim c2 As Long = 0
                     Dim total2 As Double = 0.0
                     If d2.Assembly.Count > 0 Then

@@ -21,6 +21,13 @@ Namespace BO
         Workers = 3
         ''' <summary>Собрание участников строительства (of one building).</summary>
         Builders = 4
+        ''' <summary>Kinds 132's AssemblyController compares with and no section sets (absentee rules, notification copy,
+        ''' the electronic meeting platforms' statistics); no stored meeting has them.</summary>
+        FarmAssembly = 5
+        SroAssembly = 6
+        OutOfCourtAssembly = 7
+        RETP = 8
+        RSKS = 9
     End Enum
 
     ''' <summary>
