@@ -430,7 +430,7 @@ Partial Public Class CreditorsNotificationForm
                             LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                                fname, splitFilePath,
                                                                                Nothing,
-                                                                               ActionType.PrintDocument,
+                                                                               ActionType.GenerateDocument,
                                                                                SectionType.CreditorsRegister,
                                                                                "Document")
                         Else
@@ -438,7 +438,7 @@ Partial Public Class CreditorsNotificationForm
                             LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                                fname, htmlDoc,
                                                                                Nothing,
-                                                                               ActionType.PrintDocument,
+                                                                               ActionType.GenerateDocument,
                                                                                SectionType.CreditorsRegister,
                                                                                "Document")
                         End If
@@ -652,7 +652,7 @@ Partial Public Class CreditorsNotificationForm
                             LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                                fname, total_pdfPath,
                                                                                Nothing,
-                                                                               ActionType.PrintDocument,
+                                                                               ActionType.GenerateDocument,
                                                                                SectionType.CreditorsRegister,
                                                                                "Document")
                         End If
@@ -792,7 +792,7 @@ Partial Public Class CreditorsNotificationForm
                         LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                            name, destPdfPath,
                                                                            Nothing,
-                                                                           ActionType.PrintDocument,
+                                                                           ActionType.GenerateDocument,
                                                                            SectionType.CreditorsRegister,
                                                                            "Document")
                     Next

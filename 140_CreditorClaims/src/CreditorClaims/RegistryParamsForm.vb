@@ -321,7 +321,7 @@ Public Class RegistryParamsForm
     If String.IsNullOrEmpty(saveFilePath) Then Exit Sub
 
     Dim fileName = (New System.IO.FileInfo(saveFilePath)).Name
-    Dim actionCode = ActionType.Generate
+    Dim actionCode = ActionType.GenerateDocument
     Dim sectionCode = SectionType.Document
 
     AddInfoToLogAboutGenerationDocument(_procTypeID, _procID, fileName, saveFilePath, Nothing, actionCode, sectionCode, "Document")
