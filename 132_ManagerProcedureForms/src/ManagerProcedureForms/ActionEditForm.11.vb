@@ -326,7 +326,7 @@ Namespace ManagerProcedureForms
       RefreshParams()
       LogsController.AddInfoToLogAboutGenerationDocument(_procedureId, FolderId,
                                                          GetSelectedDocument.name, tPath, GetSelectedDocument.document_id, Logs.ActionType.GenerateDocument,
-                                                         Logs.SectionType.ManagerProcedureActionDoc, "Document")
+                                                         Logs.SectionType.Documents, "Document")
       SendStatistic(DMStatisticSections.GenerateDocxDocument)
     End Sub
 

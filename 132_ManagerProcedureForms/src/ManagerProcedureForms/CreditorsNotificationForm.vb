@@ -431,7 +431,7 @@ Partial Public Class CreditorsNotificationForm
                                                                                fname, splitFilePath,
                                                                                Nothing,
                                                                                ActionType.GenerateDocument,
-                                                                               SectionType.CreditorsRegister,
+                                                                               SectionType.CreditorClaims,
                                                                                "Document")
                         Else
                             ComBO.OpenWordDocument(htmlDoc, True, False, False, False, False, "")
@@ -439,7 +439,7 @@ Partial Public Class CreditorsNotificationForm
                                                                                fname, htmlDoc,
                                                                                Nothing,
                                                                                ActionType.GenerateDocument,
-                                                                               SectionType.CreditorsRegister,
+                                                                               SectionType.CreditorClaims,
                                                                                "Document")
                         End If
                     End If
@@ -653,7 +653,7 @@ Partial Public Class CreditorsNotificationForm
                                                                                fname, total_pdfPath,
                                                                                Nothing,
                                                                                ActionType.GenerateDocument,
-                                                                               SectionType.CreditorsRegister,
+                                                                               SectionType.CreditorClaims,
                                                                                "Document")
                         End If
                     End If
@@ -793,7 +793,7 @@ Partial Public Class CreditorsNotificationForm
                                                                            name, destPdfPath,
                                                                            Nothing,
                                                                            ActionType.GenerateDocument,
-                                                                           SectionType.CreditorsRegister,
+                                                                           SectionType.CreditorClaims,
                                                                            "Document")
                     Next
 

@@ -268,7 +268,7 @@ Partial Public Class ActionDocumentForm
 
 
         LogsController.AddInfoToLogAboutGenerationDocument(_managerProcedureId, _projectGroupId, GetSelectedDocument.name, file, GetSelectedDocument.document_id, _
-                                                            Logs.ActionType.GenerateDocument, Logs.SectionType.Document, "Document")
+                                                            Logs.ActionType.GenerateDocument, Logs.SectionType.Documents, "Document")
 
         SendDatamartStatistic(DMStatisticSections.CreateServiceDocument)
     End Sub

@@ -322,7 +322,7 @@ Public Class RegistryParamsForm
 
     Dim fileName = (New System.IO.FileInfo(saveFilePath)).Name
     Dim actionCode = ActionType.GenerateDocument
-    Dim sectionCode = SectionType.Document
+    Dim sectionCode = SectionType.Documents
 
     AddInfoToLogAboutGenerationDocument(_procTypeID, _procID, fileName, saveFilePath, Nothing, actionCode, sectionCode, "Document")
   End Sub

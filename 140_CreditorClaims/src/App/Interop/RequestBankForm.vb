@@ -305,7 +305,7 @@ Public Class RequestBankForm
                      CreditorClaims.WorkspaceState.CurrentUser?.Id,
                      String.Format("Пакет_запросов_в_банк_для_{0}", CreditorClaims.PathHelper2.ReplaceInvalidFileNameChars(_debtorName, "_"c)),
                      Path.GetDirectoryName(fileNames.FirstOrDefault), Nothing, OBVEVO.Domain.Logs.ActionType.GenerateDocument,
-                     OBVEVO.Domain.Logs.SectionType.Processing,
+                     OBVEVO.Domain.Logs.SectionType.Documents,
                      "Document")
                 Catch ex As Exception
                     statusOk = False

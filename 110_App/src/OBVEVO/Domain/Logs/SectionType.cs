@@ -56,5 +56,20 @@ namespace OBVEVO.Domain.Logs
         /// </summary>
         [LogInfo("Публикации в СМИ")]
         MassMediaPublications,
+
+        /// <summary>
+        /// The sections 140's action journal sends a statistic for when one is picked; no log is written under them and
+        /// they have no label, so the journal's section list does not offer them.
+        /// </summary>
+        Monitoring,
+        Messages,
+        Declarations,
+        Auction,
+        Meeting,
+        Subsidiary_Documents,
+        Subsidiary_Financial_Analysis,
+        MotivatedOpinion,
+        Subsidiary_ParticipationMeetings,
+        Subsidiary_CadastralAnalytics,
     }
 }
