@@ -169,12 +169,12 @@ Public Class DocumentActions2
 
 		If DebtorSigningsSonDocIds.Contains(sonDoc) Then
 			' Position in DebtorSigningsSonDocIds picks the worker type, so the array order must
-			' be kept. Indexes 0 and 1 (324, 10156) pass Nothing, 2 (10356) passes SendToDebtorSR
-			' and 3 (10357) passes SendToDebtorPI.
+			' be kept. Indexes 0 and 1 (324, 10156) pass Nothing, 2 (10356) passes T8
+			' and 3 (10357) passes T8a.
 			Dim index = Array.IndexOf(DebtorSigningsSonDocIds, sonDoc)
 			Dim worker_type As TypeWorkerPacketRequest = Nothing
 			If index > 1 Then
-				worker_type = If(index = 2, TypeWorkerPacketRequest.SendToDebtorSR, TypeWorkerPacketRequest.SendToDebtorPI)
+				worker_type = If(index = 2, TypeWorkerPacketRequest.T8, TypeWorkerPacketRequest.T8a)
 			End If
 			Dim wsel As New WorkersPacketRequestForm(state.DebtorID, state.ManProcId,
 								   worker_type)

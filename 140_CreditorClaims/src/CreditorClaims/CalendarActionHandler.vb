@@ -29,8 +29,8 @@ Public Class CalendarActionHandler
 
     ''' <summary>
     ''' Order matters: DispatchCalendarAction picks the analysis type by position. Indexes 0 and 1
-    ''' (324, 10156) give Standart, 2 (10356) gives Recomendations, 3 (10357) gives
-    ''' NoRecomendations. Appending or reordering ids changes which analysis opens.
+    ''' (324, 10156) give Notification, 2 (10356) gives T8, 3 (10357) gives
+    ''' T8a. Appending or reordering ids changes which analysis opens.
     ''' </summary>
     Private Shared ReadOnly WorkersForAnalyzeDeals As Long() = New Long() {324, 10156, 10356, 10357}
 
@@ -191,11 +191,11 @@ Public Class CalendarActionHandler
         ElseIf WorkersForAnalyzeDeals.Contains(workId) Then
             'Определяем тип анализа в зависимости от Id работы
             Dim index As Integer = Array.IndexOf(WorkersForAnalyzeDeals, workId)
-            Dim typeAnalyze As TypeWorkerPacketRequest = TypeWorkerPacketRequest.Standart
-            ' Example: workId 10357 is at index 3, so index = 2 is false and NoRecomendations is
-            ' used. Indexes 0 and 1 keep Standart.
+            Dim typeAnalyze As TypeWorkerPacketRequest = TypeWorkerPacketRequest.Notification
+            ' Example: workId 10357 is at index 3, so index = 2 is false and T8a is
+            ' used. Indexes 0 and 1 keep Notification.
             If index > 1 Then
-                typeAnalyze = If(index = 2, TypeWorkerPacketRequest.Recomendations, TypeWorkerPacketRequest.NoRecomendations)
+                typeAnalyze = If(index = 2, TypeWorkerPacketRequest.T8, TypeWorkerPacketRequest.T8a)
             End If
             Dim dealsFrm = New WorkerPacketRequestForm(cal_group_title.DebtorID, cal_group_title.ManProcId, typeAnalyze)
             dealsFrm.ShowDialog(cal_group_title.MainForm)
