@@ -452,8 +452,8 @@ Namespace CreditorClaims
             For Each docRow In documentDS.Document
 
                 ' Only court, certificate, covering and notice documents are listed.
-                If docRow.type = DocumentType.Суд OrElse docRow.type = DocumentType.Справка OrElse _
-                docRow.type = DocumentType.Сопроводительный OrElse docRow.type = DocumentType.Уведомление Then
+                If docRow.type = DocumentType.Confirm OrElse docRow.type = DocumentType.Request OrElse _
+                docRow.type = DocumentType.DocumentOnBuilding OrElse docRow.type = DocumentType.GroupLetter Then
 
                     docGroupValuesRow = docGroupValuesDS.DocumentGroupValues.FirstOrDefault(Function(docGr) docGr.document_id = docRow.document_id)
 

@@ -149,7 +149,7 @@ Partial Public Class ActionDocumentForm
                         ctlParamGrid.DataLoad(ParamGridSettings, CType(ParamGridController, IController), _generationContext.paramCache.Props.DefaultView, False)
                         ctlParamGrid.EndLoading()
                         ctlParamGrid.RefreshView()
-                        Dim paramsVisible = _generationContext.paramCache.Props.Count > 0 AndAlso (_state.State.CurrentItem IsNot Nothing OrElse Not _state.StateT.CurrentItemT.ItemDocumentType = DocumentType.Auction)
+                        Dim paramsVisible = _generationContext.paramCache.Props.Count > 0 AndAlso (_state.State.CurrentItem IsNot Nothing OrElse Not _state.StateT.CurrentItemT.ItemDocumentType = DocumentType.Report)
 
                         ctlParamGrid.Visible = paramsVisible
                         cbCopyFile.Visible = paramsVisible

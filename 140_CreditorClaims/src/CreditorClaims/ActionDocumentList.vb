@@ -95,7 +95,7 @@ Public Class ActionDocumentList
         Dim x As ActionDocumentListItem
         For Each item In actionDocumnetsGroup
             ' Same type filter as ShowLabels.
-            If item.doctype = DocumentType.Petition OrElse item.doctype = DocumentType.Outbox OrElse item.doctype = DocumentType.AdditionalDoc Then
+            If item.doctype = DocumentType.Confirm OrElse item.doctype = DocumentType.Request OrElse item.doctype = DocumentType.GroupLetter Then
                 If _custom OrElse Not DocumentGroupBO.DocumentsOnBuildings.Contains(item.d_documentgroup_id) Then
                     x = New ActionDocumentListItem(item)
                     Me.pnlItems.Controls.Add(x)
@@ -124,7 +124,7 @@ Public Class ActionDocumentList
     Private Function ShowLabels(ByVal ds As ActionDocumentDS) As Integer
         Dim counts As Integer = 0
         For Each row As ActionDocumentDS.ActionDocumentRow In ds.ActionDocument.Rows
-            If row.doctype = DocumentType.Petition OrElse row.doctype = DocumentType.Outbox OrElse row.doctype = DocumentType.AdditionalDoc Then
+            If row.doctype = DocumentType.Confirm OrElse row.doctype = DocumentType.Request OrElse row.doctype = DocumentType.GroupLetter Then
                 counts = counts + 1
             End If
         Next

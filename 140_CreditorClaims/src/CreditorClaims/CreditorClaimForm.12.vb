@@ -45,7 +45,7 @@ Partial Public Class CreditorClaimForm
                 parentId = ItemGroupBO.GetById(row.group_id).ItemGroup(0).parent_group_id
             End If
             'Недвижимость
-            If parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Realty).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Estate).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.ResidentialHouse).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Premises).ToString Then
+            If parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Здание_сооружение).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Земельный_участок).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Жилое).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Помещение).ToString Then
                 Dim emp As String = DBCommon.GetGuid(DBCommon.SystemItemGroups.None).ToString
                 ' The inventory number is always the first part, so it needs no separator.
                 If Not row.Isinventory_numberNull Then description = description & "Инв. № " & row.inventory_number
@@ -69,7 +69,7 @@ Partial Public Class CreditorClaimForm
                         description += IIf(description = "", reinfo.Address.ToString, ", " & reinfo.Address.ToString)
                     End If
                 End If
-            ElseIf parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Cars).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Airplanes).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Vessels).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Safes).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Draglines).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Equipment).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.OtherMovables).ToString Then
+            ElseIf parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Транспорт_легковой).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Airplanes).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Вода_надводная).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Safes).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Спецтехника).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Equipment).ToString OrElse parentId.ToString = DBCommon.GetGuid(DBCommon.SystemItemGroups.Самоходные_машины_и_прицепы_к_ним_Прочее).ToString Then
                 If Not row.Isinventory_numberNull Then description = description & "Инв. № " & row.inventory_number
                 If Not row.Ismade_yearNull Then description += IIf(description = "", "Год выпуска: " & row.made_year.ToString(), ", год выпуска: " & row.made_year.ToString())
                 If Not row.IsquantityNull Then

@@ -51,11 +51,11 @@ Public Class ImportAssetsForm
         Dim parentGroup As DBCommon.SystemItemGroups
         Select Case _formType
             Case typeKM.OS 'форма №23
-                parentGroup = DBCommon.SystemItemGroups.ABSTRACT_UO
+                parentGroup = DBCommon.SystemItemGroups.OS
             Case typeKM.Material 'форма №31
-                parentGroup = DBCommon.SystemItemGroups.STOCKLISTTMZ
+                parentGroup = DBCommon.SystemItemGroups.Resources
             Case typeKM.DebtorDepts 'форма №24
-                parentGroup = DBCommon.SystemItemGroups.PAYMENT_GROUP
+                parentGroup = DBCommon.SystemItemGroups.DeptorsDebt
             Case Else 'при любом другом значении enum TypeKM
                 ComboBoxAssetGroup.Enabled = False
                 ComboBoxAssetGroup.SelectedItem = -1

@@ -446,7 +446,7 @@ Partial Public Class ItemEditForm
         comboValuta.Text = "рубль"
 
         ' Accounts are reloaded only for the ForSale system group.
-        If GroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.ForSale) Then
+        If GroupId = DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets) Then
             ReloadAccounts("")
         End If
 

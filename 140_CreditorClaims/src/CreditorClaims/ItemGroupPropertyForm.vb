@@ -68,7 +68,7 @@ Public Class ItemGroupPropertyForm
         ' and the ELSEItems group.
         sb.Append(String.Format("NOT {0} and parent_group_id Is Null and iscustom = 0 and ", "group_id = '00000001-0000-0000-0000-000000000000'"))
         sb.AppendFormat("kind = {0} ", CType(m_SelectedType.Value, Integer))
-        sb.AppendFormat("AND not group_id = '{0}' ", DBCommon.GetGuid(SystemItemGroups.ELSEItems))
+        sb.AppendFormat("AND not group_id = '{0}' ", DBCommon.GetGuid(SystemItemGroups.Others))
         If m_GroupType >= 0 Then sb.AppendFormat("AND group_type = {0}", m_GroupType)
 
         ' Binds once; later calls only change RowFilter on the same view.

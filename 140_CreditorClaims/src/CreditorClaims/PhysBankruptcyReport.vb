@@ -536,7 +536,7 @@ Namespace CreditorClaims
                     listItemModels.Name = If(itemListRow.IsnameNull, "", itemListRow.name)
                     listItemModels.Exclude = itemListRow.Isitem_excludeNull OrElse itemListRow.item_exclude
                     listItemModels.PricePermanent = If(itemListRow.Isprice_permanentNull, 0, itemListRow.price_permanent)
-                    If itemListRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.ИнойОбъектБалансовойСтоимостьюНаБалансе) OrElse itemListRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.Здание) Then
+                    If itemListRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.ИнойОбъектБалансовойСтоимостьюНаБалансе) OrElse itemListRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.Buildings) Then
                         listItemModels.PriceEstimation = If(itemListRow.Isitem_sumNull, 0, itemListRow.item_sum)
                     Else
                         listItemModels.PriceEstimation = If(itemListRow.Isprice_estimationNull, 0, itemListRow.price_estimation)

@@ -173,7 +173,7 @@ Public Class RealEstateForm
             Case 2
                 secondary_group = DBCommon.GetGuid(DBCommon.SystemItemGroups.Constructions)
             Case 3
-                secondary_group = DBCommon.GetGuid(DBCommon.SystemItemGroups.RealEstateNU)
+                secondary_group = DBCommon.GetGuid(DBCommon.SystemItemGroups.InsulatedSpace)
         End Select
 
         ' Duplicates are looked for only within this procedure and this group. The same cadastral

@@ -1069,7 +1069,7 @@ Public Class MailInPropsForm
                 vehicleDialog.ShowDialog(Me)
             Case 3
                 Me.Hide()
-                Dim groupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.BankAccounts)
+                Dim groupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets)
                 Dim senderName As String = linkSender.txtText.Text
                 Dim itemDialog As New ItemEditForm(Guid.Empty, groupId, _manProcId, senderName, True, False)
                 itemDialog.ShowDialog(Me)

@@ -184,6 +184,16 @@ Partial Module DBCommon
         ''' </summary>
         DEPOSITFINANCIAL = 85
         DEPOSITSECURITIES = 86
+        ''' <summary>
+        ''' Groups only 140's forms name (the claim form's movables, the citizen's bankruptcy report's priced-by-sum
+        ''' objects, the item form's and the property form's left-out groups); no system row stands for them in the
+        ''' schema, and their ids (from the value) collide with no EnumGuid.
+        ''' </summary>
+        Airplanes = 87
+        Safes = 88
+        ИнойОбъектБалансовойСтоимостьюНаБалансе = 89
+        Income = 90
+        cgStandard = 91
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
