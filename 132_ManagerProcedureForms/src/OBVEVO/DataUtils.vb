@@ -69,10 +69,10 @@ Namespace OBVEVO
                 ' removed.
                 If (itm.Group <> -1) Then
                     ' An item is removed when the debtor has no account of the matching type and
-                    ' its group is not the procedure's own group. Type 2 rows keep AccountingRuble
-                    ' items and type 3 rows keep AccountingCurrency items.
-                    If ((itm.Group = AccountingGroupsEnum.AccountingRuble AndAlso aptCount = 0 AndAlso managerProcedureAccountGroup <> AccountingGroupsEnum.AccountingRuble) Or _
-                       (itm.Group = AccountingGroupsEnum.AccountingCurrency AndAlso akrCount = 0 AndAlso managerProcedureAccountGroup <> AccountingGroupsEnum.AccountingCurrency)) Then
+                    ' its group is not the procedure's own group. Type 2 rows keep Makings
+                    ' items and type 3 rows keep Mortgage items.
+                    If ((itm.Group = AccountingGroupsEnum.Makings AndAlso aptCount = 0 AndAlso managerProcedureAccountGroup <> AccountingGroupsEnum.Makings) Or _
+                       (itm.Group = AccountingGroupsEnum.Mortgage AndAlso akrCount = 0 AndAlso managerProcedureAccountGroup <> AccountingGroupsEnum.Mortgage)) Then
                         CreditorAccountCombobox.Items.RemoveAt(i)
                     End If
                 End If

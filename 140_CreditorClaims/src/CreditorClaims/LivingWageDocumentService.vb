@@ -170,8 +170,8 @@ Public Class LivingWageDocumentService
         End If
         ' A payout from the debtor account group needs the debtor's main account. Without it,
         ' nothing is saved and a message is returned.
-        If info.ReceivingPaymentsInfo.AccountGroup = CInt(AccountingGroupsEnum.Deptor) Then
-            Dim debtorAccount = Enumerable.FirstOrDefault(Of DeptorAccountDS.DeptorAccountRow)(DeptorAccountBO.GetByDeptorIdAndAccountType(debtorId, AccountingGroupsEnum.Deptor).DeptorAccount)
+        If info.ReceivingPaymentsInfo.AccountGroup = CInt(AccountingGroupsEnum.DebtorsFounds) Then
+            Dim debtorAccount = Enumerable.FirstOrDefault(Of DeptorAccountDS.DeptorAccountRow)(DeptorAccountBO.GetByDeptorIdAndAccountType(debtorId, AccountingGroupsEnum.DebtorsFounds).DeptorAccount)
             If debtorAccount IsNot Nothing Then
                 transaction.deptor_account_id = debtorAccount.deptor_account_id
             Else
