@@ -103,8 +103,8 @@ Partial Public Class MainController
             Try
                 mainDBImport.StartImport(fileName, typeKM, selectItemAssistantGroup)
 
-                ' The progress form appears only when the import has not already reached Success.
-                If Not mainDBImport.ProcArgs.State = State.Success Then
+                ' The progress form appears only when the import has not already reached EndProcess.
+                If Not mainDBImport.ProcArgs.State = State.EndProcess Then
                     Dim formProgress = New FormProgress("Импорт данных инвентаризации.", mainDBImport)
                     formProgress.ShowDialog()
                     formProgress.Dispose()
@@ -331,9 +331,9 @@ Partial Public Class MainController
                 )
             form.ShowDialog()
             ' Each step is null-conditional, so a closed form without an import or result skips
-            ' the whole block. Only Success selects the imported procedure.
+            ' the whole block. Only EndProcess selects the imported procedure.
             Select Case form?.ImportProcedure?.ProcArgs?.State
-                Case State.Success
+                Case State.EndProcess
                     ' The procedure is selected first and only then saved to the server, using ids
                     ' from the same import.
                     SelectManagerProcedure(form.ImportProcedure.GetManagerId, form.ImportProcedure.GetDebtorId, form.ImportProcedure.GetProcedureId, Nothing)

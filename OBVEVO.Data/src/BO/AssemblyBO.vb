@@ -57,6 +57,22 @@ Namespace BO
         CM_Chairman = 10
         <CodeAndDescription("Член комитета кредиторов", "Член комитета кредиторов")>
         CM_Member = 11
+        ''' <summary>
+        ''' The participation states 140's RepresentativeForm offers (the first three, with the text its list shows, read
+        ''' from their names) and switches on; no other file names them.
+        ''' </summary>
+        <CodeAndDescription("Участвует", "Участвует")>
+        Uchastvuet = 12
+        <CodeAndDescription("Передал голос", "Передал голос")>
+        Peredal_golos = 13
+        <CodeAndDescription("Участвует в голосовании", "Участвует в голосовании")>
+        Uchastvuet_v_vot = 14
+        Net_Svedeniy = 15
+        Prisoedinilsya = 16
+        Proigral_Vibori = 17
+        Sniat_targ_upravlyausheho = 18
+        Konkursn_nabludateli = 19
+        Vremen_uprav_n_sobran_kreditorov = 20
     End Enum
 
     ''' <summary>
