@@ -381,7 +381,7 @@ Partial Public Class DebtorForm
             End Using
             ' The Yes button opens the declension editor and keeps the form open without saving.
             ' Any other answer falls through to the save.
-            If result = CustomButtonResult.YesButton Then
+            If result = CustomButtonResult.Button1 Then
                 UpdateDeclension()
                 lnkNameDeclension.OpenDeclensionForm("Склонение ФИО гражданина")
                 _flagFourth = False

@@ -45,7 +45,7 @@ Namespace CreditorClaims
 			End If
 			' When the name has changed and the user agrees, the save stops here and the
 			' declension form opens. The user has to press the button again to store the profile.
-			If Not IsNameDeclensionUnchanged() AndAlso ShowNameChangeDialog() = CustomMessageBox.CustomButtonResult.Yes Then
+			If Not IsNameDeclensionUnchanged() AndAlso ShowNameChangeDialog() = CustomMessageBox.CustomButtonResult.Button1 Then
 				RefreshNameDeclension()
 				lnkNameDeclension.OpenDeclensionForm("Склонение ФИО управляющего")
 				DeclensionPending = False

@@ -159,7 +159,7 @@ Public Class AuctionController : Inherits GridViewBase
             _messageBox.ShowDialog()
             ' False only when the user picks the second button; any other result, including
             ' closing the dialog, returns True.
-            If _messageBox.CustomButtonResult = CustomMessageBox.CustomButtonResult.Button2Pressed Then
+            If _messageBox.CustomButtonResult = CustomMessageBox.CustomButtonResult.Button2 Then
                 Return False
             End If
         End Using
