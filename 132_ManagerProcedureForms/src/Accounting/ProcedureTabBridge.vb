@@ -77,7 +77,7 @@ Namespace Accounting
                 .DebtorId = onByConfig.ManagerProcedure.DebtorId,
                 .ManProcId = onByConfig.ManagerProcedure.ManProcId,
                 .ProcedureName = String.Format("{0}, {1}", onByConfig.ManagerProcedure.DebtorName, onByConfig.ManagerProcedure.ProcedureShortName),
-                .MessageType = Interop.Elrolor.Model.MessageType.ListOfPublicationDemand,
+                .MessageType = Interop.Elrolor.Model.MessageType.ArbitralDecree,
                 .ArbitralDecreeType = ArbitralDecreeType
             }
             With dataAboutMessage

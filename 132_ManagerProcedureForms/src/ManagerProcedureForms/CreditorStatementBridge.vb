@@ -107,10 +107,10 @@ Namespace ManagerProcedureForms
             dataAboutMessage.DebtorId = manProcRow.deptor_id
             dataAboutMessage.ManProcId = creditorStatement.ManProcId
             dataAboutMessage.ProcedureName = GARTARO.AutomationEFRSB.Controllers.DataAboutMessageEfrsbController.GetProcedureName(manProcRow)
-            dataAboutMessage.MessageType = Interop.Elrolor.Model.MessageType.Post
+            dataAboutMessage.MessageType = Interop.Elrolor.Model.MessageType.ReceivingCreditorDemand2
             dataAboutMessage.ArbitralDecreeType = Interop.Elrolor.Model.ArbitralDecreeType.None
             dataAboutMessage.EventName = GARTARO.AutomationEFRSB.Controllers.DataAboutMessageEfrsbController.GetEventName(dataAboutMessage.MessageType, Interop.Elrolor.Model.ArbitralDecreeType.None)
-            dataAboutMessage.MessageTypeName = GARTARO.AutomationEFRSB.Controllers.DataAboutMessageEfrsbController.GetMessageTypeName(Interop.Elrolor.Model.MessageType.Post, Interop.Elrolor.Model.ArbitralDecreeType.None)
+            dataAboutMessage.MessageTypeName = GARTARO.AutomationEFRSB.Controllers.DataAboutMessageEfrsbController.GetMessageTypeName(Interop.Elrolor.Model.MessageType.ReceivingCreditorDemand2, Interop.Elrolor.Model.ArbitralDecreeType.None)
 
             ' Values stored with the record take precedence. Otherwise the receipt date becomes
             ' the occurrence date, and the estimated date comes from the work calendar with a
@@ -148,7 +148,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Private Function SelectEfrsbDemandDSBy(manProcId As Guid, statementId As Guid, dataConnection As IDbConnection) As GARTARO.EFRSB.DB.Datasets.EfrsbDemandDS
-            Dim efrsbDemandDS = GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.SelectRowByManProcIdItemIdAndMessageTypeFromDB(manProcId, statementId, CShort(Interop.Elrolor.Model.MessageType.Post), dataConnection, Nothing, Nothing)
+            Dim efrsbDemandDS = GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.SelectRowByManProcIdItemIdAndMessageTypeFromDB(manProcId, statementId, CShort(Interop.Elrolor.Model.MessageType.ReceivingCreditorDemand2), dataConnection, Nothing, Nothing)
             ' A missing record gets a new row with a fresh id, so the dataset always holds at
             ' least one row and EfrsbDemand(0) exists for the caller. That row stays in the Added
             ' state.

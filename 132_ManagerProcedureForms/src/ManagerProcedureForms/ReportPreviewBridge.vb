@@ -441,15 +441,15 @@ Public Class ReportPreviewBridge
         ' statistic.
         Dim controller = TryCast(OBVEVO.UIBase.AMABaseController.Instance, MainController)
         Select Case status
-            Case OBVEVO.Domain.MassReport.ReportStatus.Approve
+            Case OBVEVO.Domain.MassReport.ReportStatus.Approved
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_Утвердить_Один, Nothing)
-            Case OBVEVO.Domain.MassReport.ReportStatus.Send
+            Case OBVEVO.Domain.MassReport.ReportStatus.CreditorSent
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_ОтправкаКредиторам, Nothing)
-            Case OBVEVO.Domain.MassReport.ReportStatus.Store
+            Case OBVEVO.Domain.MassReport.ReportStatus.Stored
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один, Nothing)
-            Case OBVEVO.Domain.MassReport.ReportStatus.Arbitr
+            Case OBVEVO.Domain.MassReport.ReportStatus.Sent
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_передан_АУ, Nothing)
-            Case OBVEVO.Domain.MassReport.ReportStatus.Single
+            Case OBVEVO.Domain.MassReport.ReportStatus.Unsentable
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_УчесьРапорт, Nothing)
         End Select
     End Sub

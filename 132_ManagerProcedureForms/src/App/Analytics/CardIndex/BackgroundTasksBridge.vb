@@ -24,7 +24,7 @@ Namespace App.Analytics.CardIndex
             ' Only canceled report-generation tasks take this path. The Return skips the plain
             ' status update because CancelGeneration writes the task info itself inside its
             ' transaction.
-            If taskInfo.TaskOperationType = TaskOperationType.GenerationReportEFRSB OrElse taskInfo.TaskOperationType = TaskOperationType.GenerationReportAU Then
+            If taskInfo.TaskOperationType = TaskOperationType.GenerationReportAUV2 OrElse taskInfo.TaskOperationType = TaskOperationType.GenerationReportAU Then
                 If taskInfo.TaskCurrentStatus = TaskCurrentStatusType.Canceled Then
                     CancelGeneration(taskInfo)
                     Return
@@ -40,7 +40,7 @@ Namespace App.Analytics.CardIndex
             ' one must fit that shape.
             Dim MaxArguments = JsonConvert.DeserializeObject(Of GenerationReportAU)(taskInfo.TaskOperationJson).ManagerProcedures
             Dim mpxListForCanceled = From mpx In MaxArguments
-                                     Where mpx.Value.GenerationReportStatus = GenerationReportStatusType.Canceled
+                                     Where mpx.Value.GenerationReportStatus = GenerationReportStatusType.None
             ' Canceled ids are split into batches of at most 10. For example, 23 ids give batches
             ' of 10, 10 and 3.
             Dim mpxPartedLists = New List(Of List(Of Guid))
@@ -67,7 +67,7 @@ Namespace App.Analytics.CardIndex
                 ' date.
                 Dim currentQuarter = QuarterHelper.GetQuarterByDate(Date.Now)
                 For Each listMpx In mpxPartedLists
-                    massReportDao.DeleteByStatus(listMpx, currentQuarter.EndDate, OBVEVO.Domain.MassReport.ReportStatus.Canceled, tran)
+                    massReportDao.DeleteByStatus(listMpx, currentQuarter.EndDate, OBVEVO.Domain.MassReport.ReportStatus.BackgroundProcessing, tran)
                     MassReportDAO.ClearBackgroundTasksMark(DB.g_Connection, listMpx, currentQuarter.EndDate, tran)
                 Next
                 taskInfo.TaskDateFinish = Date.Now
