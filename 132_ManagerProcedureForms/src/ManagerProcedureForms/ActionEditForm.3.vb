@@ -314,7 +314,7 @@ Partial Public Class ActionEditForm
 
                                         ' The participant is looked up by the debtor's full name.
                                         ' When none is found, the person is made non-voting.
-                                        Dim acp As AssemblyParticipant = notRegisteredParcipants.FirstOrDefault(Function(d) d.ParticipantDeptor IsNot Nothing AndAlso d.ParticipantDeptor.DeptorFullName = deptors.fullname)
+                                        Dim acp As AssemblyParticipant = notRegisteredParcipants.FirstOrDefault(Function(d) d.Name = deptors.fullname)
                                         If acp Is Nothing Then
                                             row.Item(5) = False
                                         Else
@@ -358,7 +358,7 @@ Partial Public Class ActionEditForm
                                     If row.Item(5) = True AndAlso notRegisteredParcipants.Count > 0 Then
                                         ' Here the participant is matched by the contact's full
                                         ' name, exactly and case-sensitively.
-                                        Dim acp As AssemblyParticipant = notRegisteredParcipants.FirstOrDefault(Function(d) d.ParticipantContact IsNot Nothing AndAlso d.ParticipantContact.ContactFullName = contact.ContactFullName)
+                                        Dim acp As AssemblyParticipant = notRegisteredParcipants.FirstOrDefault(Function(d) d.Name = contact.ContactFullName)
                                         If acp Is Nothing Then
                                             row.Item(5) = False
                                         Else

@@ -271,10 +271,10 @@ Partial Public Class ActionDocumentForm
                                     End If
                                     ' When an assembly participant list is loaded, a contact that
                                     ' could vote keeps the right only if it matches a participant
-                                    ' through IsCreditorEqual.
+                                    ' by its full name, as 132's copy does.
                                     If row(5) = True AndAlso participantList.Count > 0 Then
                                         Dim participantItem As AssemblyParticipant =
-                                            participantList.FirstOrDefault(Function(item) item.IsCreditorEqual(contact))
+                                            participantList.FirstOrDefault(Function(item) item.Name = contact.ContactFullName)
                                         If participantItem Is Nothing Then
                                             row(5) = False
                                         Else
@@ -317,7 +317,7 @@ Partial Public Class ActionDocumentForm
                                     row(5) = IIf(contact.ContactTypeName = "Саморегулируемая организация" OrElse contact.ContactTypeName = "Суд" OrElse isOrgIsCourt, False, True)
                                     If row(5) = True AndAlso participantList.Count > 0 Then
                                         Dim participantItem As AssemblyParticipant =
-                                            participantList.FirstOrDefault(Function(item) item.IsCreditorEqual(contact))
+                                            participantList.FirstOrDefault(Function(item) item.Name = contact.ContactFullName)
                                         If participantItem Is Nothing Then
                                             row(5) = False
                                         Else

@@ -257,11 +257,10 @@ Namespace ManagerProcedureForms
 							' With no unregistered participants loaded, this match is skipped and
 							' the vote stays as derived above.
 							If haveVote AndAlso participants.Count > 0 Then
-								' A missing contact INN is compared as an empty string.
-								Dim participant = participants.FirstOrDefault(Function(x) IsPhysical(x.ContactTypeName) AndAlso
-																							  If(contactRow.inn, "").Equals(x.INN))
+								' The participant is found by the contact's full name, as 132's copy does.
+								Dim participant = participants.FirstOrDefault(Function(x) x.Name = contactRow.ContactFullName)
 
-								' A physical person not found by INN among the meeting's physical
+								' A physical person not found among the meeting's
 								' participants loses the vote.
 								If participant Is Nothing Then
 									'По требованию аппарата
@@ -310,8 +309,7 @@ Namespace ManagerProcedureForms
 							   OrElse BankruptcyState, False, True)
 
 							If haveVote AndAlso participants.Count > 0 Then
-								Dim participant = participants.FirstOrDefault(Function(x) Not IsPhysical(x.ContactTypeName) AndAlso
-																								  (If(contactRow.inn, "").Equals(x.INN) OrElse If(contactRow.rosreestr_id, Guid.Empty).Equals(x.RosreestrID)))
+								Dim participant = participants.FirstOrDefault(Function(x) x.Name = contactRow.ContactFullName)
 
 								If participant Is Nothing Then
 									'По требованию аппарата
