@@ -1240,11 +1240,11 @@ Namespace CreditorClaims
                     Case "О_собрании_кредиторов"
                         ' The current meeting is looked up by whether the debtor is a builder. IIf
                         ' returns Object, hence the CType.
-                        Dim assembly As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(id, CType(IIf(DeptorBO.IsBuilder(manprocRow.deptor_id, Nothing), AssemblyType.Builder, AssemblyType.NotBuilder), AssemblyType))
+                        Dim assembly As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(id, CType(IIf(DeptorBO.IsBuilder(manprocRow.deptor_id, Nothing), AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType))
 
                         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.AssemblyMessage(New GARTARO.Data.CS.CreditorMeeting.AssemblyAdapter(assembly), manprocRow.manager_id, manprocRow.procedure_id, manprocRow.deptor_id, Nothing, elrolorClassName)
                     Case "О_результатах_собрания_кредиторов"
-                        Dim assembly As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(id, CType(IIf(DeptorBO.IsBuilder(manprocRow.deptor_id, Nothing), AssemblyType.Builder, AssemblyType.NotBuilder), AssemblyType))
+                        Dim assembly As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(id, CType(IIf(DeptorBO.IsBuilder(manprocRow.deptor_id, Nothing), AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType))
                         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.AssemlbyResultMessage(New GARTARO.Data.CS.CreditorMeeting.AssemblyAdapter(assembly), manprocRow.manager_id, manprocRow.procedure_id, manprocRow.deptor_id, Nothing, elrolorClassName)
                     Case Else
                         If System.Windows.Forms.MessageBox.Show("Открыть личный кабинет на ЕФРСБ", "Автоматическая отправка сообщения " & currentTask.Тип.Второстепенный & " не реализована. Открыть личный кабинет на ЕФРСБ?", System.Windows.Forms.MessageBoxButtons.YesNo) = System.Windows.Forms.DialogResult.Yes Then

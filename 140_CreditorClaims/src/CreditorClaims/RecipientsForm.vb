@@ -71,7 +71,7 @@ Public Class RecipientsForm
                 Sub()
                     Select Case args.FormName
                         Case "OpenContactForm"
-                            Dim lookupForm As New StandartLookup.FormLookup(New LookupSettings("Все контрагенты", New LookupFilter() {LFilters.Contacts}, TypeLookup.Single))
+                            Dim lookupForm As New StandartLookup.FormLookup(New LookupSettings("Все контрагенты", New LookupFilter() {LFilters.Contacts}, TypeLookup.Lookup))
                             If lookupForm.ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso lookupForm.MyState.SelectItem IsNot Nothing Then
                                 Dim fullName As String = String.Empty
                                 Dim fullAddress As String = String.Empty
