@@ -240,6 +240,19 @@ Public Class PartCTests
     End Sub
 
     <Fact>
+    Public Sub ARegistryRowCarriesItsCreditorsInnAndAddress()
+        Dim contactId = Guid.NewGuid()
+        Execute(String.Format("INSERT INTO Contact (contact_id, inn, post_index, region1, city, a_address) VALUES ('{0}', '7707083893', '117997', 'Москва', 'Москва', 'ул. Вавилова, 19')", contactId))
+        Dim registryId = Guid.NewGuid()
+        Execute(String.Format("INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, queue, part) VALUES ('{0}', '{1}', '{2}', 3, 1)", registryId, _manProcId, contactId))
+        Dim ds As New CreditorRegistryDS()
+        CreditorRegistryBO.GetById(registryId, ds)
+        Dim row = ds.CreditorRegistry.Single()
+        Assert.Equal("7707083893", row._inn)
+        Assert.Equal("117997, Москва, Москва, ул. Вавилова, 19", String.Join(", ", row._post_index, row._region1, row._city, row._a_address))
+    End Sub
+
+    <Fact>
     Public Sub ACreditorVotesWithItsShareOfTheRegistrysVotingClaims()
         Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES ('{0}', '{1}', '{2}', '{3}')", _manProcId, Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid()))
         Dim bank = Guid.NewGuid(), supplier = Guid.NewGuid(), assemblyId = Guid.NewGuid()
