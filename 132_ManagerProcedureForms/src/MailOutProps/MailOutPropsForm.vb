@@ -166,7 +166,7 @@ Partial Public Class MailOutPropsForm
             End If
         End If
 
-        linkRecipient.Init(New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.OPF), False)
+        linkRecipient.Init(New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Lookup), False)
 
         mo_MeasureTextProvider = New RequestDescriptionBuilder(mg_ProcID, mg_ParentProcID)
 
@@ -242,7 +242,7 @@ Partial Public Class MailOutPropsForm
     ''' </summary>
     Private Sub SelectTypeRequest(ByVal typeReply As Integer)
         Select Case typeReply
-            Case RequestTypeEnum.ContractorClaimReview
+            Case RequestTypeEnum.RequestBeIncludedInRCC
                 comboTypeRequest.SelectedValue = typeReply
             Case Else
         End Select
@@ -997,7 +997,7 @@ Partial Public Class MailOutPropsForm
         ResetMailInTextBoxes(sender, e)
 
         'при ответе на требование кредитора предлагаем отметить направление возражения
-        If comboTypeRequest.SelectedValue = RequestTypeEnum.ContractorClaimReview AndAlso mb_ContunueToFill Then
+        If comboTypeRequest.SelectedValue = RequestTypeEnum.RequestBeIncludedInRCC AndAlso mb_ContunueToFill Then
             Dim mailin = mo_MailInDO.MailIn.FirstOrDefault(Function(row) row.mail_id = mo_MailOutRow.reply_id)
             If Not mailin Is Nothing AndAlso Not mailin.Isclaim_idNull Then
                 Dim creditorClaim = CreditorClaimBO.GetById(mailin.claim_id, Nothing)
@@ -1481,13 +1481,13 @@ Partial Public Class MailOutPropsForm
         ' ahead of Contacts. Other values use LSuiteFilters.CCD, as in the constructor.
         Select Case CInt(comboTypeRequest.SelectedValue)
             Case 1
-                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.OPF)
+                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Lookup)
             Case 2
-                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.OPF)
+                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Lookup)
             Case 3
-                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsBank, LFilters.Contacts}, TypeLookup.OPF)
+                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsBank, LFilters.Contacts}, TypeLookup.Lookup)
             Case Else
-                lookupSet = New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.OPF)
+                lookupSet = New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Lookup)
         End Select
 
         linkRecipient.Init(lookupSet, False)

@@ -325,8 +325,8 @@ Namespace ManagerProcedureForms
       ' Запись в лог.
       RefreshParams()
       LogsController.AddInfoToLogAboutGenerationDocument(_procedureId, FolderId,
-                                                         GetSelectedDocument.name, tPath, GetSelectedDocument.document_id, Logs.ActionType.Generation,
-                                                         Logs.SectionType.ManagerProcedureActionDoc, "Document")
+                                                         GetSelectedDocument.name, tPath, GetSelectedDocument.document_id, Logs.ActionType.GenerateDocument,
+                                                         Logs.SectionType.Documents, "Document")
       SendStatistic(DMStatisticSections.GenerateDocxDocument)
     End Sub
 

@@ -23,15 +23,15 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Public Class AssemblyActions
 
-            Public Shared CreditorsSection As New OBVEVO.UIBase.Action("AssemblyCreditorSection", "Собрание кредиторов", "claim-list.png", ActionTypes.Activate)
+            Public Shared CreditorsSection As New OBVEVO.UIBase.Action("AssemblyCreditorSection", "Собрание кредиторов", "claim-list.png", ActionTypes.Checked)
 
-            Public Shared CommitteeSection As New OBVEVO.UIBase.Action("AssemblyCommitteeCreditorSection", "Комитет кредиторов", "claim-list.png", ActionTypes.Activate)
+            Public Shared CommitteeSection As New OBVEVO.UIBase.Action("AssemblyCommitteeCreditorSection", "Комитет кредиторов", "claim-list.png", ActionTypes.Checked)
 
-            Public Shared WorkerSection As New OBVEVO.UIBase.Action("AssemblyWorkerSection", "Собрание работников", "claim-list.png", ActionTypes.Activate)
+            Public Shared WorkerSection As New OBVEVO.UIBase.Action("AssemblyWorkerSection", "Собрание работников", "claim-list.png", ActionTypes.Checked)
 
-            Public Shared DevelopersSection As New OBVEVO.UIBase.Action("AssemblyDevelopers", "Собрание дольщиков", "claim-list.png", ActionTypes.Activate)
+            Public Shared DevelopersSection As New OBVEVO.UIBase.Action("AssemblyDevelopers", "Собрание дольщиков", "claim-list.png", ActionTypes.Checked)
 
-            Public Shared ElectronicSection As New OBVEVO.UIBase.Action("«Перейти в раздел электронных собраний кредиторов»", "Электронное собрание", "claim-list.png", ActionTypes.Activate)
+            Public Shared ElectronicSection As New OBVEVO.UIBase.Action("«Перейти в раздел электронных собраний кредиторов»", "Электронное собрание", "claim-list.png", ActionTypes.Checked)
 
         End Class
 
@@ -337,7 +337,7 @@ Namespace ManagerProcedureForms
         Public Function SelectInitiators() As String
             Dim lookupSettings As New OBVEVO.UIBase.Lookup.LookupSettings("Выбор кредитора",
                                                                            New OBVEVO.UIBase.Lookup.LookupFilter() {OBVEVO.UIBase.Lookup.LFilters.Creditors},
-                                                                           OBVEVO.UIBase.Lookup.TypeLookup.Standart)
+                                                                           OBVEVO.UIBase.Lookup.TypeLookup.Lookup)
             Dim lookupForm As New OBVEVO.UIBase.Lookup.StandartLookup.FormLookup(lookupSettings)
             ' Cancelling returns an empty string rather than "[]", so the page tells "no selection
             ' made" apart from an empty result.
@@ -352,7 +352,7 @@ Namespace ManagerProcedureForms
         Public Sub CheckRosreestrField()
             ' The warning applies only to new-meeting and old-participant assemblies. Once the
             ' user ticks "don't show again", it is skipped until that setting is cleared.
-            If Me.AssemblyType = OBVEVO.Data.BO.AssemblyType.NewMeeting OrElse Me.AssemblyType = OBVEVO.Data.BO.AssemblyType.OldParticipant Then
+            If Me.AssemblyType = OBVEVO.Data.BO.AssemblyType.Creditors OrElse Me.AssemblyType = OBVEVO.Data.BO.AssemblyType.BuilderCreditors Then
                 If Not Settings.Instance.DoNotShowNotFoundRosreestrForNewMeeting Then
                     Dim procedureData = ManagerProcedureBO.GetByManProcId(Me.AMAState.ManProcId)
                     If procedureData.ManagerProcedure.FirstOrDefault().Isrosreestr_idNull Then
@@ -381,7 +381,7 @@ Namespace ManagerProcedureForms
                         ' Btn1 is the first custom button, "Заполнить наименование Росреестра". It
                         ' opens the procedure properties on the tab that holds the Rosreestr
                         ' field.
-                        If result = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Btn1 Then
+                        If result = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Button1 Then
                             Using frm As New ManagerProcedureForm(Me.AMAState.ManProcId, "AdditionalTab", Nothing)
                                 frm.ShowDialog(Me.AMAState.MainForm)
                             End Using

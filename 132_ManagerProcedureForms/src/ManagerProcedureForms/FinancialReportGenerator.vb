@@ -75,7 +75,7 @@ Public Class FinancialReportGenerator
     Public Overloads Sub Start(Optional ByVal includeNotIncluded As Boolean = False)
         mdlIncludeNotIncluded = includeNotIncluded
         Dim td As Threading.Thread = New Threading.Thread(AddressOf LoadReportPage)
-        ProcArgs.State = State.StartLoading
+        ProcArgs.State = State.StartProcess
         ProcArgs.Count = 100
         td.Start()
     End Sub
@@ -819,8 +819,8 @@ Public Class FinancialReportGenerator
 
             If (LicenseState.LicenseState.IsTrial AndAlso isTest) Then
                 OBVEVO.Reports.BO.ComBO.OpenDocumentInPDF(testSaveasExe)
-                ProcArgs.State = State.FinishedLoading
-                LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.Generate, SectionType.Documents, "Document")
+                ProcArgs.State = State.EndProcess
+                LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
             Else
                 '##############################
                 '##start document with file####
@@ -828,8 +828,8 @@ Public Class FinancialReportGenerator
                 Dim msWordApplicationForStartDoc As New Word.ApplicationClass
                 msWordApplicationForStartDoc.Visible = False
                 msWordApplicationForStartDoc.Options.ConfirmConversions = False
-                LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.Generate, SectionType.Documents, "Document")
-                ProcArgs.State = State.FinishedLoading
+                LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
+                ProcArgs.State = State.EndProcess
                 msWordApplicationForStartDoc.Visible = True
                 msWordApplicationForStartDoc.Documents.Open(testSaveasExe)
             End If

@@ -231,7 +231,7 @@ Public Class PacketRequestBridge
         Dim fileItemInfo As FileInfo
         For Each docPath In validFilePath
             fileItemInfo = New FileInfo(docPath)
-            LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, WorkspaceState.CurrentUser?.Id, fileItemInfo.Name, docPath, Guid.Empty, ActionType.Generate, SectionType.Documents, "Document")
+            LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, WorkspaceState.CurrentUser?.Id, fileItemInfo.Name, docPath, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
         Next
     End Sub
 
@@ -676,9 +676,9 @@ Public Class PacketRequestBridge
         Using ofrm As New FormMessageCustomButtons(message, "", firstButtonText, secondButtonText, "", WinAPIWrapper.GetSystemIcon(MessageBoxIcon.Exclamation), 450, False)
             ofrm.ShowDialog(_owner)
             Select Case ofrm.CustomButtonResult
-                Case CustomButtonResult.Cancel
+                Case CustomButtonResult.Button2
                     Return False
-                Case CustomButtonResult.Sign
+                Case CustomButtonResult.Button1
                     Return True
                 Case Else
                     Return False
@@ -1039,13 +1039,13 @@ Public Class PacketRequestBridge
             Dim lookupSettings As LookupSettings
             Select Case organizationType
                 Case "ifns"
-                    lookupSettings = New LookupSettings("Выбор ИФНС", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Contact)
+                    lookupSettings = New LookupSettings("Выбор ИФНС", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Lookup)
                 Case "court"
-                    lookupSettings = New LookupSettings("Выбор суда", New LookupFilter() {LFilters.ContactsJudg, LFilters.Contacts}, TypeLookup.Contact)
+                    lookupSettings = New LookupSettings("Выбор суда", New LookupFilter() {LFilters.ContactsJudg, LFilters.Contacts}, TypeLookup.Lookup)
                 Case "gibdd"
-                    lookupSettings = New LookupSettings("Выбор ГИБДД", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Contact)
+                    lookupSettings = New LookupSettings("Выбор ГИБДД", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Lookup)
                 Case Else
-                    lookupSettings = New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Contact)
+                    lookupSettings = New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup)
             End Select
 
             Dim lookup As New FormLookup(lookupSettings)

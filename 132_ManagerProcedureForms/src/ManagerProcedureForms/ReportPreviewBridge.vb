@@ -77,10 +77,10 @@ Public Class ReportPreviewBridge
         ' and "Нет" gives False.
         Using form As New GARTARO.Data.CS.CustomMessageBox.FormMessageCustomButtons(message, String.Empty, "Да", "Нет", "Отмена", System.Drawing.SystemIcons.Question, 350, False)
             form.ShowDialog(owner)
-            If form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Custom3 OrElse form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.None Then
+            If form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Button3 OrElse form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.None Then
                 Return Nothing
             Else
-                Return form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Custom1
+                Return form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Button1
             End If
         End Using
     End Function
@@ -441,15 +441,15 @@ Public Class ReportPreviewBridge
         ' statistic.
         Dim controller = TryCast(OBVEVO.UIBase.AMABaseController.Instance, MainController)
         Select Case status
-            Case OBVEVO.Domain.MassReport.ReportStatus.Approve
+            Case OBVEVO.Domain.MassReport.ReportStatus.Approved
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_Утвердить_Один, Nothing)
-            Case OBVEVO.Domain.MassReport.ReportStatus.Send
+            Case OBVEVO.Domain.MassReport.ReportStatus.CreditorSent
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_ОтправкаКредиторам, Nothing)
-            Case OBVEVO.Domain.MassReport.ReportStatus.Store
+            Case OBVEVO.Domain.MassReport.ReportStatus.Stored
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один, Nothing)
-            Case OBVEVO.Domain.MassReport.ReportStatus.Arbitr
+            Case OBVEVO.Domain.MassReport.ReportStatus.Sent
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_передан_АУ, Nothing)
-            Case OBVEVO.Domain.MassReport.ReportStatus.Single
+            Case OBVEVO.Domain.MassReport.ReportStatus.Unsentable
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_УчесьРапорт, Nothing)
         End Select
     End Sub

@@ -71,7 +71,7 @@ Namespace CreditorClaims
 
             Dim ev As Thread = New Thread(AddressOf RunGeneration)
 
-            ProcArgs.State = Sys.State.Ok
+            ProcArgs.State = Sys.State.StartProcess
             ProcArgs.Count = 100
 
             Call ev.Start()
@@ -536,7 +536,7 @@ Namespace CreditorClaims
                     listItemModels.Name = If(itemListRow.IsnameNull, "", itemListRow.name)
                     listItemModels.Exclude = itemListRow.Isitem_excludeNull OrElse itemListRow.item_exclude
                     listItemModels.PricePermanent = If(itemListRow.Isprice_permanentNull, 0, itemListRow.price_permanent)
-                    If itemListRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.ИнойОбъектБалансовойСтоимостьюНаБалансе) OrElse itemListRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.Здание) Then
+                    If itemListRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.ИнойОбъектБалансовойСтоимостьюНаБалансе) OrElse itemListRow.group_id = DBCommon.GetGuid(DBCommon.SystemItemGroups.Buildings) Then
                         listItemModels.PriceEstimation = If(itemListRow.Isitem_sumNull, 0, itemListRow.item_sum)
                     Else
                         listItemModels.PriceEstimation = If(itemListRow.Isprice_estimationNull, 0, itemListRow.price_estimation)
@@ -771,15 +771,15 @@ Namespace CreditorClaims
 
                 If (Launcher.Host.IsTrial = True AndAlso isTestUser <> False) Then
                     ComBO.OpenDocumentInPDF(destinationPath)
-                    ProcArgs.State = Sys.State.Complit
-                    LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, _dificationId, destinationFileName, destinationPath, Guid.Empty, ActionType.GenerationDocument, SectionType.FinancialAnalysis, "Document")
+                    ProcArgs.State = Sys.State.EndProcess
+                    LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, _dificationId, destinationFileName, destinationPath, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
                 Else
                     Dim wordApplication As New Word.ApplicationClass
                     wordApplication.Visible = False
                     wordApplication.Options.ConfirmConversions = False
-                    LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, _dificationId, destinationFileName, destinationPath, Guid.Empty, ActionType.GenerationDocument, SectionType.FinancialAnalysis, "Document")
+                    LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, _dificationId, destinationFileName, destinationPath, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
 
-                    ProcArgs.State = Sys.State.Complit
+                    ProcArgs.State = Sys.State.EndProcess
                     wordApplication.Visible = True
                     wordApplication.Documents.Open(destinationPath)
                 End If

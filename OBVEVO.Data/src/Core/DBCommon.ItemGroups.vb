@@ -197,6 +197,16 @@ Partial Module DBCommon
         Отложенные_налоговые_активы = 89
         <CodeAndDescription("Права__требования", "Права требования")>
         Права__требования = 90
+        ''' <summary>
+        ''' Groups only 140's forms name (the claim form's movables, the citizen's bankruptcy report's priced-by-sum
+        ''' objects, the item form's and the property form's left-out groups); no system row stands for them in the
+        ''' schema, and their ids (from the value) collide with no EnumGuid.
+        ''' </summary>
+        Airplanes = 92
+        Safes = 93
+        ИнойОбъектБалансовойСтоимостьюНаБалансе = 94
+        Income = 95
+        cgStandard = 96
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>

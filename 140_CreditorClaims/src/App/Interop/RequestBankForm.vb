@@ -304,8 +304,8 @@ Public Class RequestBankForm
                     OBVEVO.Data.LogsController.AddInfoToLogAboutGenerationDocument(AMAState.ManProcId,
                      CreditorClaims.WorkspaceState.CurrentUser?.Id,
                      String.Format("Пакет_запросов_в_банк_для_{0}", CreditorClaims.PathHelper2.ReplaceInvalidFileNameChars(_debtorName, "_"c)),
-                     Path.GetDirectoryName(fileNames.FirstOrDefault), Nothing, OBVEVO.Domain.Logs.ActionType.Created,
-                     OBVEVO.Domain.Logs.SectionType.Processing,
+                     Path.GetDirectoryName(fileNames.FirstOrDefault), Nothing, OBVEVO.Domain.Logs.ActionType.GenerateDocument,
+                     OBVEVO.Domain.Logs.SectionType.Documents,
                      "Document")
                 Catch ex As Exception
                     statusOk = False
