@@ -141,7 +141,7 @@ namespace App.Contacts
         }
 
         /// <summary>
-        /// Guarantee groups take item_sum as both book and market value. Other groups take book
+        /// Cash and VAT groups (rights, valued at face) take item_sum as both book and market value. Other groups take book
         /// from price_permanent, and market from price_sold when TakeSoldPrice is set and the item
         /// is sold with a price, otherwise from price_estimation.
         /// </summary>
@@ -153,8 +153,8 @@ namespace App.Contacts
 
             OBVEVO.Data.DBCommon.SystemItemGroups группа = OBVEVO.Data.DBCommon.GetItemGroup(req.group_id);
 
-            if (группа == OBVEVO.Data.DBCommon.SystemItemGroups.ГарантийныеОбязательстваВзыскатели ||
-                группа == OBVEVO.Data.DBCommon.SystemItemGroups.ГарантийныеОбязательстваДолжники)
+            if (группа == OBVEVO.Data.DBCommon.SystemItemGroups.CashAssets ||
+                группа == OBVEVO.Data.DBCommon.SystemItemGroups.NDS)
             {
                 баланс = рыночная = req.item_sum;
             }
