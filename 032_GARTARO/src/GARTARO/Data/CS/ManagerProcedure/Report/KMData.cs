@@ -7,7 +7,6 @@ using OBVEVO.Data.BO;
 using OBVEVO.Domain.ItemInfo;
 using System;
 using System.Collections.Generic;
-using System.Data;
 using System.Linq;
 using System.Text;
 using static OBVEVO.Data.DBCommon;
@@ -89,7 +88,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report
             var allCustomGroups = ItemGroupBO.GetList(manProcRow.manproc_id).ItemGroup
                 .Where(x => x.iscustom && !x.showall).ToList();
             var debtorDebts = DeptorDebtsBO.GetDeptors(manProcRow.manproc_id, true).DeptorsDebt
-                .Where(x => x.Field<bool?>("not_included") != true).ToList();
+                .Where(x => x.Isnot_includedNull() || !x.not_included).ToList();
 
             var extrafloatingAssets = ПолучитьВнеоборотныеАктивы(itemsByGroupId, allCustomGroups);
             var floatingAssets = ПолучитьОборотныеАктивы(itemsByGroupId, allCustomGroups, debtorDebts);
