@@ -65,13 +65,13 @@ Public Class AccountGroupPropsForm
         Dim theDeptorAccountForm = New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount(_sonDoc, _creditorClaimDate, bridge, _deptorAccountDS, mprocId, _managerProcId, WorkspaceState.CurrentUser.Id, False, False, False)
         ' NewRow only builds a detached row used as a template; it is never added to the table.
         Dim newRow = CType(_deptorAccountDS.DeptorAccount.NewRow(), DeptorAccountDS.DeptorAccountRow)
-        newRow.account_type = DebtorBankAccount.AccountTypeId.DeptorAccount
+        newRow.account_type = AccountTypeEnum.Pledge
         theDeptorAccountForm.DebtorBankAccount = DebtorAccountHelper.GetDebtorBankAccount(newRow)
         If theDeptorAccountForm.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Dim account = theDeptorAccountForm.DebtorBankAccount
-            ' The result is returned only if the purpose is still the debtor's main account;
+            ' The result is returned only if the purpose is still the pledge account (3);
             ' cancelling or changing it yields an empty string.
-            If account.BankAccountPurpose = DebtorBankAccount.AccountTypeId.DeptorAccount Then
+            If account.BankAccountPurpose = AccountTypeEnum.Pledge Then
                 account.Remainder = String.Empty
                 ' Comma-decimal and day.month.year strings, the formats the page expects.
                 account.StartingBalance = "0,00"

@@ -110,7 +110,7 @@ Partial Public Class AccountTransactionForm
                 ' opens.
                 If buttonResult = CustomButtonResult.Button1 Then
                     DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, DMStatisticSections.OpenDependentsFromTransaction, Nothing)
-                    Dim debtorForm As New DebtorEditorDialog(_manProcId, "DebtorPhysicalProps")
+                    Dim debtorForm As New DebtorForm(_manProcId, "DebtorPhysicalProps")
                     Dim dialogRes As DialogResult
                     Using debtorForm
                         dialogRes = debtorForm.ShowDialog(Me)

@@ -360,7 +360,7 @@ Namespace ManagerProcedureForms
             ElseIf ContactBO.GetById(member.Id.Value, Nothing, Nothing).Contact.Count = 0 Then
                 res = ""
             Else
-                Dim contactForm As New ContactDialog(member.Id.Value)
+                Dim contactForm As New ContactEditForm(member.Id.Value)
                 If contactForm.ShowDialog() = DialogResult.OK Then
                     res = JsonDBFactory.ContactByID(member.Id.Value, member.IsChecked, member.IsRegistred,
                                                     CBool(If(member.IsNotification.HasValue, member.IsNotification, False) AndAlso member.IsChecked),

@@ -44,7 +44,7 @@ Public Class ContactList
     End Function
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
-        Return New ContactDialog()
+        Return New ContactEditForm()
     End Function
 
     ''' <summary>
@@ -133,7 +133,7 @@ Public Class ContactList
                 isIP = forceEdit
             End If
             If showEditor AndAlso isIP = True Then
-                Dim deptorFolder As New ContactDialog(True, _row.contact_id, ManProcId, False, False)
+                Dim deptorFolder As New ContactEditForm(True, _row.contact_id, ManProcId, False, False)
                 If deptorFolder.ShowDialog() <> Windows.Forms.DialogResult.OK Then
                     ' The cancel is logged as a deletion so that it pairs with the creation entry.
                     ContactBO.Delete(_row.contact_id)

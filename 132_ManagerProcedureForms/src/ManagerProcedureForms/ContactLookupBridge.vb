@@ -13,7 +13,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Public Sub OpenContactFormReadOnly(contactId As Guid, Optional owner As Form = Nothing) Implements IBankStatementBridge.OpenContactFormReadOnly
             Dim isReadOnly As Boolean = True
-            Dim form As New ContactDialog(contactId, isReadOnly)
+            Dim form As New ContactEditForm(contactId, isReadOnly)
             form.ShowDialog(owner)
         End Sub
 

@@ -65,7 +65,7 @@ Public Class ContactTypeList
     End Function
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
-        Return New ContactDialog(_contactType)
+        Return New ContactEditForm(_contactType)
     End Function
 
     ''' <summary>
@@ -145,7 +145,7 @@ Public Class ContactTypeList
                 isIP = forceEdit
             End If
             If showEditor AndAlso isIP Then
-                Dim deptorFolder As New ContactDialog(True, _row.contact_id, ManProcId, False, False)
+                Dim deptorFolder As New ContactEditForm(True, _row.contact_id, ManProcId, False, False)
                 If deptorFolder.ShowDialog() <> Windows.Forms.DialogResult.OK Then
                     ' The deletion is audited so that it pairs with the creation entry above.
                     ContactBO.Delete(_row.contact_id)

@@ -225,7 +225,7 @@ Namespace ManagerProcedureForms
         Public Overrides Function CreateDialogNewObjectOfAnalytics(ByVal _bankCardNums As OBVEVO.Analytics.Serialization.ContactLite, ByVal reditorClaim As Boolean, Optional ByVal tSpouseFolder As Boolean = True) As DataRow
 
             ' Builds a creditor contact from analytics data, saves it at once, and may then ask
-            ' the user to confirm it in ContactDialog. Returns the saved row, or Nothing when
+            ' the user to confirm it in ContactEditForm. Returns the saved row, or Nothing when
             ' ResolveContact gives Nothing or the dialog is not confirmed. In the second case the
             ' saved record has already been deleted again.
             Dim objContactFull As OBVEVO.Analytics.Serialization.ContactFull
@@ -281,7 +281,7 @@ Namespace ManagerProcedureForms
                 ' caller passes in.
                 dr.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company)
                 ds.Contact.AddContactRow(dr)
-                ' The record is written before the dialog is shown, because ContactDialog is
+                ' The record is written before the dialog is shown, because ContactEditForm is
                 ' opened with dr.contact_id and works on the stored contact. Cancelling therefore
                 ' needs the explicit Delete below; dropping the row alone would leave the contact
                 ' in the database.
@@ -302,7 +302,7 @@ Namespace ManagerProcedureForms
                 ' confirmation, even if its name is empty.
                 If tSpouseFolder AndAlso bLockSpouseFolder Then
                     'Форма выбора папки под кредитора
-                    Dim formClSF As New ContactDialog(True, dr.contact_id, Me.ManProcId, False, False)
+                    Dim formClSF As New ContactEditForm(True, dr.contact_id, Me.ManProcId, False, False)
                     ' Any result other than OK, including closing the window, removes the contact
                     ' created just above.
                     If formClSF.ShowDialog <> DialogResult.OK Then
@@ -437,7 +437,7 @@ Namespace ManagerProcedureForms
                 End If
 
                 ds.Contact.AddContactRow(dr)
-                ' Saved before the dialog so that ContactDialog can open the stored contact by id;
+                ' Saved before the dialog so that ContactEditForm can open the stored contact by id;
                 ' a cancelled dialog deletes it again.
                 OBVEVO.Data.BO.ContactBO.Create(ds, Nothing)
 
@@ -450,7 +450,7 @@ Namespace ManagerProcedureForms
 
                 If tSpouseFolder AndAlso bLockSpouseFolder Then
                     'Форма выбора папки под кредитора
-                    Dim formClSF As New ContactDialog(True, dr.contact_id, Me.ManProcId, False, False)
+                    Dim formClSF As New ContactEditForm(True, dr.contact_id, Me.ManProcId, False, False)
                     ' The cancel path mirrors ContactCreditors. The record is deleted, the
                     ' deletion is logged against ManProcId and Nothing is returned.
                     If formClSF.ShowDialog <> DialogResult.OK Then

@@ -118,7 +118,7 @@ Namespace ManagerProcedureForms
     End Sub
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
-      Return New ContactDialog
+      Return New ContactEditForm
     End Function
 
     ''' <summary>
@@ -173,14 +173,14 @@ Namespace ManagerProcedureForms
         ' Contacts created here are always typed OrgDeptor, whatever the analytics record holds.
         OrgDeptor.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company)
         OrgDeptorDs.Contact.AddContactRow(OrgDeptor)
-        ' The contact is saved and journaled before any editor opens, because ContactDialog is
+        ' The contact is saved and journaled before any editor opens, because ContactEditForm is
         ' given the contact_id of an already stored contact. Cancelling that dialog therefore
         ' deletes the stored contact again.
         OBVEVO.Data.BO.ContactBO.Create(OrgDeptorDs)
         AuditLogger.AddJournal(OrgDeptorDs, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId)
         If showEditor = True AndAlso
            editAfterCreate = True Then
-          If (New ContactDialog(
+          If (New ContactEditForm(
             True, OrgDeptor.contact_id, ManProcId, False, False)).ShowDialog = Windows.Forms.DialogResult.OK Then
             Return OrgDeptor
           Else
@@ -235,7 +235,7 @@ Namespace ManagerProcedureForms
     End Function
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
-      Return New ContactDialog(OBVEVO.Data.DBCommon.ContactType.Bank)
+      Return New ContactEditForm(OBVEVO.Data.DBCommon.ContactType.Bank)
     End Function
 
     ''' <summary>
@@ -296,7 +296,7 @@ Namespace ManagerProcedureForms
           editAfterCreate = True
         End If
         ds.Contact.AddContactRow(Bank)
-        ' As in ContactList2, the bank must exist in the database before ContactDialog is opened
+        ' As in ContactList2, the bank must exist in the database before ContactEditForm is opened
         ' on its contact_id.
         OBVEVO.Data.BO.ContactBO.Create(ds)
         AuditLogger.AddJournal(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId)
@@ -307,7 +307,7 @@ Namespace ManagerProcedureForms
         End If
         If showEditor = True AndAlso
            setAddress = True Then
-          If (New ContactDialog(
+          If (New ContactEditForm(
             True, Bank.contact_id, ManProcId, False, False)).ShowDialog = Windows.Forms.DialogResult.OK Then
             Return Bank
           Else

@@ -17,7 +17,7 @@ Namespace ManagerProcedureForms
 
             ' Shown without an owner. Returns the first contact row as a bank model, or Nothing on
             ' cancel or when there is no row.
-            Dim frm As New ContactDialog(banksonDoc)
+            Dim frm As New ContactEditForm(banksonDoc)
             If frm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 Dim contactRow As ContactDS.ContactRow = frm.ContactCache.Contact.FirstOrDefault
                 If contactRow IsNot Nothing Then

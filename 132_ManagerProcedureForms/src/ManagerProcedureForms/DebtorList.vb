@@ -72,7 +72,7 @@ Public Class DebtorList
                 ' Returns Nothing when the limit dialog is cancelled. The limit id that is chosen
                 ' goes to the editor.
                 If (f.ShowDialog() = DialogResult.OK) Then
-                    Return New DebtorEditorDialog(WorkspaceState.CurrentManagerId, f.LimitId, _deptorId)
+                    Return New DebtorForm(WorkspaceState.CurrentManagerId, f.LimitId, _deptorId)
                 End If
 
             Else
@@ -82,7 +82,7 @@ Public Class DebtorList
         Else
 
             ' Without a limit, the editor gets empty manager and limit ids.
-            Return New DebtorEditorDialog(Guid.Empty, Guid.Empty, _deptorId)
+            Return New DebtorForm(Guid.Empty, Guid.Empty, _deptorId)
 
         End If
         Return Nothing
@@ -180,7 +180,7 @@ Public Class DebtorList
             End If
 
             If showEditor AndAlso isEmptyRequireFields Then
-                Dim deptorFolder As New DebtorEditorDialog(WorkspaceState.CurrentManagerId, row.deptor_id, _deptorId)
+                Dim deptorFolder As New DebtorForm(WorkspaceState.CurrentManagerId, row.deptor_id, _deptorId)
                 If deptorFolder.ShowDialog() <> Windows.Forms.DialogResult.OK Then
                     DeptorBO.Delete(row.deptor_id)
                     Return Nothing

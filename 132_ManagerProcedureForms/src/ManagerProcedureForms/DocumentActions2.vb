@@ -122,7 +122,7 @@ Public Class DocumentActions2
 			If (state.ProcedureID <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew) AndAlso
 				state.ProcedureID <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)) Then
 
-				Dim accountsForm As New DebtorEditorDialog(state.ManProcId)
+				Dim accountsForm As New DebtorForm(state.ManProcId)
 				accountsForm.tabProps.SelectedTab = accountsForm.tabAccount
 
 				AddHandler accountsForm.Shown,

@@ -280,7 +280,7 @@ Public Class LivingWageRepaymentBridge
 		If mode = "DebtorReceivingPayments" Then
 			DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.MassCreateTransAccLoadRecivDataDialog)
 		End If
-		Dim frm = If(String.IsNullOrEmpty(mode), New DebtorEditorDialog(manProcId), New DebtorEditorDialog(manProcId, mode))
+		Dim frm = If(String.IsNullOrEmpty(mode), New DebtorForm(manProcId), New DebtorForm(manProcId, mode))
 		Dim dialogResult = frm.ShowDialog(owner)
 		Select Case dialogResult
 			Case Windows.Forms.DialogResult.OK
@@ -358,8 +358,8 @@ Public Class LivingWageRepaymentBridge
 	End Function
 
 	Public Function CheckIsRecursiveOwner(owner As Windows.Forms.Form) As Boolean Implements IMassiveRepaymentBridge.CheckIsRecursiveOwner
-		' Returns True when the owner already is a DebtorEditorDialog.
-		Return TypeOf owner Is DebtorEditorDialog
+		' Returns True when the owner already is a DebtorForm.
+		Return TypeOf owner Is DebtorForm
 	End Function
 
 	Public Sub CreateMailOut(mailOutInfo As OBVEVO.Domain.Mails.MailOutInfo) Implements IMassiveRepaymentBridge.CreateMailOut

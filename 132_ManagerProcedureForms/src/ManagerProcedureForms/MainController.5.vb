@@ -138,14 +138,14 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ChangeManager()
-        Dim addMember As New ManagerPropertiesForm(CreditorClaims.WorkspaceState.CurrentManagerId, False)
+        Dim addMember As New FormManagerProps(CreditorClaims.WorkspaceState.CurrentManagerId, False)
         If addMember.ShowDialog(AMAState.MainForm) = System.Windows.Forms.DialogResult.OK Then
             LoadCurrentManager(Nothing)
         End If
     End Sub
 
     Public Function ConfirmManagerChange() As Boolean
-        Dim addMember As New ManagerPropertiesForm(CreditorClaims.WorkspaceState.CurrentManagerId, False)
+        Dim addMember As New FormManagerProps(CreditorClaims.WorkspaceState.CurrentManagerId, False)
         If addMember.ShowDialog(AMAState.MainForm) = System.Windows.Forms.DialogResult.OK Then
             ' Returns True only on OK. The current manager is not reloaded here, unlike
             ' ChangeManager.
@@ -161,7 +161,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub OpenProcedureEditor(ManagerProcedureListDataTable As String)
-        Dim cud As New DebtorEditorDialog(AMAState.ManProcId, ManagerProcedureListDataTable)
+        Dim cud As New DebtorForm(AMAState.ManProcId, ManagerProcedureListDataTable)
         cud.ShowDialog(AMAState.MainForm)
     End Sub
 

@@ -25,7 +25,7 @@ Namespace ManagerProcedureForms
         Private Sub linkToFormManager_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkToFormManager.LinkClicked
             ' OK in the properties dialog closes this form with OK while RegistrationRequested
             ' stays False. This is how the caller tells that path from the registration button.
-            Using _formControlSize As New ManagerPropertiesForm(_procedureLegalCaseId, False)
+            Using _formControlSize As New FormManagerProps(_procedureLegalCaseId, False)
                 If _formControlSize.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                     Me.DialogResult = System.Windows.Forms.DialogResult.OK
                 End If

@@ -49,7 +49,7 @@ Namespace ManagerProcedureForms
 							Else
 								unId = Owner._procedureTypeId
 							End If
-							Dim debtorForm As New DebtorEditorDialog(Owner._managerId, Owner._deptorId, unId)
+							Dim debtorForm As New DebtorForm(Owner._managerId, Owner._deptorId, unId)
 							If debtorForm.ShowDialog() = DialogResult.OK Then
 								Dim debtorDs As DeptorDS
 								' The debtor is read again after OK, so the page gets the values
@@ -82,7 +82,7 @@ Namespace ManagerProcedureForms
 						Exit Select
 
 					Case "OpenManagerProps"
-						Dim managerForm As New ManagerPropertiesForm(Owner._managerId)
+						Dim managerForm As New FormManagerProps(Owner._managerId)
 						managerForm.ShowDialog()
 
 						managerName = String.Empty

@@ -403,7 +403,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Sub OnDeptorLinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
-            Dim ifrm As New DebtorEditorDialog(_managerId, _deptorId, _procedureTypeId)
+            Dim ifrm As New DebtorForm(_managerId, _deptorId, _procedureTypeId)
             ' Builder status is read before the dialog so a change can be detected after it.
             Dim bIsBuilder As Boolean = BO.DeptorBO.IsBuilder(_deptorId)
             Dim manprocDS = BO.ManagerProcedureBO.GetByManProcId(_manProcId)

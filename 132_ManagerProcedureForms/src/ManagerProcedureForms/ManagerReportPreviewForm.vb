@@ -697,7 +697,7 @@ Namespace ManagerProcedureForms
                             Case "OpenSubsidiaryForm"
                                 senderStr = JsonConvert.SerializeObject(ManagerReportData.SubsidiaryDataCollect())
                             Case "OpenManagerProps"
-                                Dim mdb = New ManagerPropertiesForm(WorkspaceState.CurrentManagerId, False)
+                                Dim mdb = New FormManagerProps(WorkspaceState.CurrentManagerId, False)
 
                                 ' The email warning text is turned on when the procedure row
                                 ' already holds a manager email.
@@ -784,7 +784,7 @@ Namespace ManagerProcedureForms
                             Case "OpenDebtorProps"
                                 ' Cancelling any of these dialogs leaves senderStr empty, so the
                                 ' page receives an empty result and keeps its current content.
-                                Dim mdb = New DebtorEditorDialog(managerProcedureData.manager_id, managerProcedureData.deptor_id, managerProcedureData.procedure_id)
+                                Dim mdb = New DebtorForm(managerProcedureData.manager_id, managerProcedureData.deptor_id, managerProcedureData.procedure_id)
 
                                 If mdb.ShowDialog() = DialogResult.OK Then
                                     senderStr = JsonConvert.SerializeObject(ManagerReportData.DebtorDataCollect(managerProcedureData, _reportDate))
@@ -809,7 +809,7 @@ Namespace ManagerProcedureForms
                                 End If
 
                             Case "OpenDebtorPropsPhysicalTab"
-                                Dim mdb = New DebtorEditorDialog(managerProcedureData.manproc_id, "DebtorPhysicalProps")
+                                Dim mdb = New DebtorForm(managerProcedureData.manproc_id, "DebtorPhysicalProps")
 
                                 If mdb.ShowDialog() = DialogResult.OK Then
                                     senderStr = JsonConvert.SerializeObject(ManagerReportData.DebtorDataCollect(managerProcedureData, _reportDate))
@@ -958,7 +958,7 @@ Namespace ManagerProcedureForms
 
             ' The account editor opens whatever its result is, and the account data is always
             ' collected and returned afterwards.
-            Dim debtorForm = New DebtorEditorDialog(managerProcedureData.manproc_id, "DebtorAccountTab")
+            Dim debtorForm = New DebtorForm(managerProcedureData.manproc_id, "DebtorAccountTab")
             debtorForm.ShowDialog()
             Return JsonConvert.SerializeObject(ManagerReportData.GetDebtorBankAccountsDataCollect(managerProcedureData, reportDate))
         End Function
@@ -2366,7 +2366,7 @@ Namespace ManagerProcedureForms
                         Alert.Info(Me, "Выбранная запись не найдена в таблице контрагентов.")
                         Return String.Empty
                     End If
-                    Dim mdb = New ContactDialog(associationId)
+                    Dim mdb = New ContactEditForm(associationId)
 
                     If mdb.ShowDialog(Me) <> DialogResult.OK Then
                         Return String.Empty

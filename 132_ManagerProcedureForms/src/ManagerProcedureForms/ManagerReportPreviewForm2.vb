@@ -523,7 +523,7 @@ Public Class ManagerReportPreviewForm2
                                data = JsonConvert.SerializeObject(ManagerReportData.SubsidiaryDataCollect())
 
                            Case "OpenManagerProps"
-                               Dim managerForm As New ManagerPropertiesForm(WorkspaceState.CurrentManagerId, False)
+                               Dim managerForm As New FormManagerProps(WorkspaceState.CurrentManagerId, False)
                                If managerForm.ShowDialog() = DialogResult.OK Then
                                    ' Re-read after OK because the dialog may have changed the row
                                    ' read before Invoke.
@@ -634,7 +634,7 @@ Public Class ManagerReportPreviewForm2
                                End If
 
                            Case "OpenDebtorProps"
-                               Dim debtorForm As New DebtorEditorDialog(baseManProc.manager_id, baseManProc.deptor_id, baseManProc.procedure_id)
+                               Dim debtorForm As New DebtorForm(baseManProc.manager_id, baseManProc.deptor_id, baseManProc.procedure_id)
                                If debtorForm.ShowDialog() = DialogResult.OK Then
                                    data = JsonConvert.SerializeObject(ManagerReportData.DebtorDataCollect(baseManProc, _reportDate))
                                End If
@@ -646,7 +646,7 @@ Public Class ManagerReportPreviewForm2
                                End If
 
                            Case "OpenDebtorPropsAccountsTab"
-                               Dim accountsForm As New DebtorEditorDialog(baseManProc.manproc_id, "DebtorAccountTab")
+                               Dim accountsForm As New DebtorForm(baseManProc.manproc_id, "DebtorAccountTab")
                                If accountsForm.ShowDialog() = DialogResult.OK Then
                                    data = JsonConvert.SerializeObject(ManagerReportData.GetDebtorBankAccountsDataCollect(baseManProc, _reportDate))
                                End If
@@ -688,7 +688,7 @@ Public Class ManagerReportPreviewForm2
                                ' Guid.Empty, a notice is shown and the page gets empty data.
                                Dim contactGuid As Guid = Util.ParseGuid(args.Data)
                                If contactGuid <> Guid.Empty Then
-                                   Dim contactForm As New ContactDialog(contactGuid)
+                                   Dim contactForm As New ContactEditForm(contactGuid)
                                    If contactForm.ShowDialog(Me) = DialogResult.OK Then
                                        Dim contact = ContactBO.GetById(contactGuid).Contact(0)
                                        Dim contactFullName As String = CStr(IIf(Not contact.IsContactFullNameNull(), contact.ContactFullName, String.Empty))

@@ -1015,9 +1015,9 @@ Namespace ManagerProcedureForms
             ' Success is an empty message. The page gets ResultHolder(True) or
             ' ResultOrError(False, message).
             If String.IsNullOrEmpty(validationMessage) Then
-                result = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.Accounting.ResultHolder(Of Boolean)(True))
+                result = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.App.Interop.ResultHolder(Of Boolean)(True))
             Else
-                result = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.App.Analytics.History.ResultOrError(Of Boolean, String)(False, validationMessage))
+                result = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.App.Messaging.ResultOrError(Of Boolean, String)(False, validationMessage))
             End If
 
             Return result

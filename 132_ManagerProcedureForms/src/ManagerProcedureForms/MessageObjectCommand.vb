@@ -128,14 +128,14 @@ Namespace ManagerProcedureForms
         Private Sub ShowContact(contactId As Guid)
             If OBVEVO.Data.BO.ContactBO.GetById(contactId, Nothing, Nothing).Contact.Count = 0 Then Return
 
-            Dim contactForm As New ContactDialog(contactId)
+            Dim contactForm As New ContactEditForm(contactId)
             contactForm.ShowDialog(_mainForm)
         End Sub
 
         Private Sub ShowManager(managerId As Guid)
             If OBVEVO.Data.BO.ManagerBO.GetById(managerId).Manager.Count = 0 Then Return
 
-            Dim managerForm As New ManagerPropertiesForm(managerId, False)
+            Dim managerForm As New FormManagerProps(managerId, False)
             managerForm.ShowDialog(_mainForm)
         End Sub
 

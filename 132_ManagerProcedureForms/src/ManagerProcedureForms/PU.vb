@@ -90,14 +90,14 @@ Namespace ManagerProcedureForms
         ''' EditProcedure follow the same rule.
         ''' </summary>
         Public Function EditManager(managerId As Guid) As ManagerDS.ManagerRow Implements IModuleRosaBridge.EditManager
-            Using ef = New ManagerPropertiesForm(managerId, False)
+            Using ef = New FormManagerProps(managerId, False)
                 If ef.ShowDialog(CurrOwner) = DialogResult.OK Then Return ef.ManagerPropsRow
             End Using
             Return Nothing
         End Function
 
         Public Function EditDeptor(debtorId As Guid, Optional manageInn As String = Nothing) As DeptorDS.DeptorRow Implements IModuleRosaBridge.EditDeptor
-            Using ef = New DebtorEditorDialog(debtorId, manageInn)
+            Using ef = New DebtorForm(debtorId, manageInn)
                 If ef.ShowDialog(CurrOwner) = DialogResult.OK Then Return ef.DebtorRow
             End Using
             Return Nothing

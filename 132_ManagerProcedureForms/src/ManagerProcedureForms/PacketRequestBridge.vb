@@ -1174,7 +1174,7 @@ Public Class PacketRequestBridge
     ''' "OpenDebtorContactInfoTab"; otherwise it is returned unchanged.
     ''' </summary>
     Public Function OpenDebtorProps(debtor As DebtorInfo, tabName As String) As DebtorInfo Implements IPacketRequestBridge.OpenDebtorProps
-        Using ofrm As DebtorEditorDialog = If(String.IsNullOrEmpty(tabName), New DebtorEditorDialog(ManProcId), New DebtorEditorDialog(ManProcId, tabName))
+        Using ofrm As DebtorForm = If(String.IsNullOrEmpty(tabName), New DebtorForm(ManProcId), New DebtorForm(ManProcId, tabName))
             If ofrm.ShowDialog(_owner) = DialogResult.OK AndAlso tabName = "OpenDebtorContactInfoTab" Then
                 debtor.JuridicalAddress.индекс = If(ofrm.DebtorRow.Ispost_indexNull, String.Empty, ofrm.DebtorRow.post_index)
                 debtor.JuridicalAddress.субъект.id = If(ofrm.DebtorRow.Isid_regionNull(), 0, ofrm.DebtorRow.id_region)

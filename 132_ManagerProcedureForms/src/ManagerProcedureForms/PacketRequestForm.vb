@@ -1226,10 +1226,10 @@ Partial Public Class PacketRequestForm
         End Try
         Dim returnValue As String
         If String.IsNullOrEmpty(message) Then
-            returnValue = JsonConvert.SerializeObject(New ResultHolder(Of Boolean)(True))
+            returnValue = JsonConvert.SerializeObject(New App.Interop.ResultHolder(Of Boolean)(True))
         Else
             ' The page tells success from failure by which result shape it gets back.
-            returnValue = JsonConvert.SerializeObject(New ResultOrError(Of Boolean, String)(False, message))
+            returnValue = JsonConvert.SerializeObject(New App.Messaging.ResultOrError(Of Boolean, String)(False, message))
         End If
         Return returnValue
 
@@ -1345,7 +1345,7 @@ Partial Public Class PacketRequestForm
             ' On success the page gets the refreshed debtor info, not only a flag.
             result = JsonConvert.SerializeObject(New ResultPair(Of Boolean, DebtorData.DebtorFullInfo)(True, GetDebtorFullInfo()))
         Else
-            result = JsonConvert.SerializeObject(New ResultOrError(Of Boolean, String)(False, message))
+            result = JsonConvert.SerializeObject(New App.Messaging.ResultOrError(Of Boolean, String)(False, message))
         End If
 
         Return result

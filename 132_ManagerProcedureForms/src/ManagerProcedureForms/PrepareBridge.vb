@@ -168,7 +168,7 @@ Public Class PrepareBridge
         Try
             Dim manPropsRow As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0)
             Dim managerId As Guid = manPropsRow.manager_id
-            Dim ManagerPropsForm = New ManagerPropertiesForm(managerId, False)
+            Dim ManagerPropsForm = New FormManagerProps(managerId, False)
             If (ManagerPropsForm.ShowDialog() = DialogResult.OK) Then
                 Dim procedureTypeLocal As String = DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(manPropsRow.procedure_id, Nothing))
                 Dim managerInfo As Manager = GetDataFromInfo(ManagerPropsForm.ManagerPropsRow, manPropsRow, procedureTypeLocal)
@@ -185,13 +185,13 @@ Public Class PrepareBridge
         Try
             Dim manPropsRow As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0)
             Dim managerId As Guid = manPropsRow.manager_id
-            Dim ManagerPropsForm = New ManagerPropertiesForm(managerId, ManagerProcedureListDataTable)
+            Dim ManagerPropsForm = New FormManagerProps(managerId, ManagerProcedureListDataTable)
             ' The warning is shown only when the procedure has its own e-mail, because the warning
             ' text says messages show the e-mail from the procedure properties rather than from
             ' the manager's card.
             ManagerPropsForm.ShowEmailWarningText = Not manPropsRow.Ismanager_emailNull AndAlso Not String.IsNullOrEmpty(manPropsRow.manager_email)
             If (ManagerPropsForm.ShowEmailWarningText) Then
-                ManagerPropsForm.SetWarningText("В сообщениях ЕФРСБ отображается эл. почта из свойств процедуры!")
+                ManagerPropsForm.ShowEmailWarning("В сообщениях ЕФРСБ отображается эл. почта из свойств процедуры!")
             End If
             If (ManagerPropsForm.ShowDialog() = DialogResult.OK) Then
                 Dim procedureTypeLocal As String = DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(manPropsRow.procedure_id, Nothing))
@@ -341,7 +341,7 @@ Public Class PrepareBridge
                 Logger.ErrorFormat("Не указан идентификатор контрагента суда в процедуре, идентификатор: {0}", sonDoc)
                 Return String.Empty
             Else
-                Dim cp As New ContactDialog(procRow.contact_id, ManagerProcedureListDataTable)
+                Dim cp As New ContactEditForm(procRow.contact_id, ManagerProcedureListDataTable)
                 If (cp.ShowDialog() = DialogResult.OK) Then
                     ' The court data is read again by contact_id, not taken from the dialog.
                     Dim data As New DebtorWorkerImport.CourtRecord(Of Court)(GetCourt(procRow))

@@ -47,11 +47,11 @@ Namespace ManagerProcedureForms
         contactId = Guid.Parse(bank.ContactId)
       End If
 
-      Dim dialog As ContactDialog
+      Dim dialog As ContactEditForm
       If contactId.HasValue Then
-        dialog = New ContactDialog(contactId.Value)
+        dialog = New ContactEditForm(contactId.Value)
       Else
-        dialog = New ContactDialog(DBCommon.ContactType.Bank)
+        dialog = New ContactEditForm(DBCommon.ContactType.Bank)
         If bank IsNot Nothing AndAlso Not bank.IsEmpty Then
           ' The prefill runs on Load, so the typed bank details appear before the user sees the
           ' dialog. An empty bank leaves the fields blank.
@@ -77,7 +77,7 @@ Namespace ManagerProcedureForms
 
     Public Function EdiReceiver(Optional contactId As Guid? = Nothing) As PaymentReceiver Implements IReceivingPaymentsBridge.EdiReceiver
       ' Without an id, a new contact of the GroupCredit type is created. Cancel returns Nothing.
-      Dim dialog As ContactDialog = If(contactId.HasValue, New ContactDialog(contactId.Value), New ContactDialog(DBCommon.ContactType.Person))
+      Dim dialog As ContactEditForm = If(contactId.HasValue, New ContactEditForm(contactId.Value), New ContactEditForm(DBCommon.ContactType.Person))
 
       If (dialog.ShowDialog(_ownerWindow) = DialogResult.OK) Then
         Return DebtorAccountHelper.ConstructPaymentReceiver(dialog.ContactCache.Contact.FirstOrDefault)

@@ -115,7 +115,7 @@ Public Class RecipientsForm
                                   ' An empty Guid shows a message, and the page then receives an
                                   ' empty string.
                                   If ilo <> Guid.Empty Then
-                                      Dim frm As New ContactDialog(ilo)
+                                      Dim frm As New ContactEditForm(ilo)
                                       If frm.ShowDialog(Me) = DialogResult.OK Then
                                           ' The row is reread after the dialog closes with OK, so
                                           ' the title and address include the edits just saved.

@@ -211,9 +211,9 @@ Partial Public Class RegisterExchangeProcedureForm
 
         ' Success serializes ResultHolder(True); failure serializes ResultOrError(False, message).
         If String.IsNullOrEmpty(msg) Then
-            Return rsp.Serialize(New Accounting.ResultHolder(Of Boolean)(True))
+            Return rsp.Serialize(New App.Interop.ResultHolder(Of Boolean)(True))
         Else
-            Return rsp.Serialize(New App.Analytics.History.ResultOrError(Of Boolean, String)(False, msg))
+            Return rsp.Serialize(New App.Messaging.ResultOrError(Of Boolean, String)(False, msg))
         End If
     End Function
 

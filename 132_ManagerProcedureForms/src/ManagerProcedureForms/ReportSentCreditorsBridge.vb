@@ -21,13 +21,13 @@ Namespace ManagerProcedureForms
             _log = log4net.LogManager.GetLogger(GetType(ReportSentCreditorsBridge))
         End Sub
         Sub OpenDebtorProps(debtorId As Guid, owner As System.Windows.Forms.IWin32Window) Implements GARTARO.MassReport.Interfaces.ReportSentCreditors.IReportSentCreditortsBridge.OpenDebtorProps
-            Using D As New DebtorEditorDialog(debtorId)
+            Using D As New DebtorForm(debtorId)
                 D.ShowDialog(owner)
             End Using
         End Sub
 
         Sub OpenManagerProps(managerId As Guid, owner As System.Windows.Forms.IWin32Window) Implements GARTARO.MassReport.Interfaces.ReportSentCreditors.IReportSentCreditortsBridge.OpenManagerProps
-            Using D As New ManagerPropertiesForm(managerId, False)
+            Using D As New FormManagerProps(managerId, False)
                 D.ShowDialog(owner)
             End Using
         End Sub

@@ -310,7 +310,7 @@ Public Class RussianPostHelper
          ' is asked to fill them in.
          If managerDS.Manager(0).russian_post_password = String.Empty OrElse managerDS.Manager(0).russian_post_login = String.Empty OrElse managerDS.Manager(0).russian_post_token = String.Empty Then
             If Alert.YesNo(owner, "Для работы с Почтой России необходимо заполнить данные для авторизации. " & vbCrLf & vbCrLf & "Заполнить данные?") Then
-               Dim new_form As Form = New ManagerPropertiesForm(WorkspaceState.CurrentManagerId, False)
+               Dim new_form As Form = New FormManagerProps(WorkspaceState.CurrentManagerId, False)
                ' Tokens are reapplied only when the properties dialog closes with OK. If it is
                ' cancelled, the earlier tokens stay set.
                If new_form.ShowDialog() = DialogResult.OK Then ApplyTokens()

@@ -20,7 +20,7 @@ Imports OBVEVO.UIBase
 
 Imports Newtonsoft.Json
 Imports log4net
-Imports RetpModule = valvinia.[mod].retp.binded.[Module]
+Imports RetpModule = valvinia.[mod].alravio.binded.[Module]
 
 Namespace OBVEVO
     Public Class Auction2Controller
@@ -832,7 +832,7 @@ Namespace OBVEVO
                                  ' The dialog is modal on the UI thread. This worker stays blocked
                                  ' until the dialog closes.
                                  webView.Invoke(Sub()
-                                                    Using actForm As New DebtorEditorDialog(actRes.ManProcId.Value)
+                                                    Using actForm As New DebtorForm(actRes.ManProcId.Value)
                                                         actForm.ShowDialog(actFrm)
                                                     End Using
                                                 End Sub)

@@ -32,7 +32,7 @@ Partial Public Class DebtorForm
     ''' <summary>
     ''' Created eagerly, so the model is not Nothing when the form opens.
     ''' </summary>
-    Private _debtorPhysicalModel As DebtorPhysicalModel = New DebtorPhysicalModel()
+    Private _debtorPhysicalModel As DebtorPhysicalModelToLoad = New DebtorPhysicalModelToLoad()
     Private _flagThird As Boolean = False
     Private _paymentReceiverInfo As PaymentReceiverTabInfo = New PaymentReceiverTabInfo()
 

@@ -226,7 +226,7 @@ Partial Public Class DebtorForm
 
                 ' A null or empty json column leaves _debtorPhysicalModel as Nothing.
                 If Not Me.DebtorRow.IsjsonNull AndAlso Not String.IsNullOrEmpty(Me.DebtorRow.json) Then
-                    _debtorPhysicalModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(Me.DebtorRow.json)
+                    _debtorPhysicalModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModelToLoad)(Me.DebtorRow.json)
                 End If
             Else
                 ' Companies have no physical-properties tab.

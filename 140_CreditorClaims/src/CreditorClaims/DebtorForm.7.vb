@@ -51,7 +51,7 @@ Namespace CreditorClaims
                 ' Unsaved grid content takes priority over the cache. If the JSON fails to parse,
                 ' the cached model is used. The result is Nothing when there is no cache.
                 If UcPhysicalProps1 IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(UcPhysicalProps1.Content) Then
-                    Return JsonConvert.DeserializeObject(Of OBVEVO.Domain.Debtor.DebtorPhysicalModel)(UcPhysicalProps1.Content).spouses
+                    Return JsonConvert.DeserializeObject(Of OBVEVO.Domain.Debtor.DebtorPhysicalModelToLoad)(UcPhysicalProps1.Content).spouses
                 Else
                     Return _debtorPhysicalModel?.spouses
                 End If
@@ -69,7 +69,7 @@ Namespace CreditorClaims
                 ' The cache is replaced only after a successful parse. On empty content or a parse
                 ' error the previous cache stays and False is returned.
                 If UcPhysicalProps1 IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(UcPhysicalProps1.Content) Then
-                    _debtorPhysicalModel = JsonConvert.DeserializeObject(Of OBVEVO.Domain.Debtor.DebtorPhysicalModel)(UcPhysicalProps1.Content)
+                    _debtorPhysicalModel = JsonConvert.DeserializeObject(Of OBVEVO.Domain.Debtor.DebtorPhysicalModelToLoad)(UcPhysicalProps1.Content)
                     Return True
                 Else
                     Return False
@@ -128,7 +128,7 @@ Namespace CreditorClaims
             ' changes.
             If Not String.IsNullOrEmpty(UcPhysicalProps1?.Content) Then
 
-                Dim deptor As DebtorPhysicalModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(UcPhysicalProps1.Content)
+                Dim deptor As DebtorPhysicalModelToLoad = JsonConvert.DeserializeObject(Of DebtorPhysicalModelToLoad)(UcPhysicalProps1.Content)
 
                 ' Lists are compared position by position, so reordering the same items counts as
                 ' a change. The first difference in spouses, then dependents, then incomes returns
@@ -361,7 +361,7 @@ Namespace CreditorClaims
                 ' the json is null or no procedure is found, an empty model is serialized instead.
                 ' Any exception returns Nothing.
                 If Not Me.DebtorRow.IsjsonNull() Then
-                    Dim debtorM As DebtorPhysicalModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(Me.DebtorRow.json)
+                    Dim debtorM As DebtorPhysicalModelToLoad = JsonConvert.DeserializeObject(Of DebtorPhysicalModelToLoad)(Me.DebtorRow.json)
 
                     Dim dt As OBVEVO.Data.ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(Me.AMAState.ManProcId)
 
@@ -487,13 +487,13 @@ Namespace CreditorClaims
         ''' </summary>
         Private Function HasSpouses() As Boolean
             Dim strProperty As String = UcPhysicalProps1.Content
-            Dim debtorModel As OBVEVO.Domain.Debtor.DebtorPhysicalModel
+            Dim debtorModel As OBVEVO.Domain.Debtor.DebtorPhysicalModelToLoad
 
             ' Empty grid content falls back to the cached model.
             If String.IsNullOrEmpty(strProperty) Then
                 debtorModel = _debtorPhysicalModel
             Else
-                debtorModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(strProperty)
+                debtorModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModelToLoad)(strProperty)
             End If
 
             Return debtorModel.spouses.Count > 0
@@ -504,12 +504,12 @@ Namespace CreditorClaims
         ''' </summary>
         Private Function HasDependents() As Boolean
             Dim strProperty As String = UcPhysicalProps1.Content
-            Dim debtorModel As OBVEVO.Domain.Debtor.DebtorPhysicalModel
+            Dim debtorModel As OBVEVO.Domain.Debtor.DebtorPhysicalModelToLoad
 
             If String.IsNullOrEmpty(strProperty) Then
                 debtorModel = _debtorPhysicalModel
             Else
-                debtorModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(strProperty)
+                debtorModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModelToLoad)(strProperty)
             End If
 
             Return debtorModel.dependents.Count > 0

@@ -25,9 +25,9 @@ Public Class SpouseSelectForm
 
     Private Sub FormSpouseSelect_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim debtor_dep As DeptorDS.DeptorRow = DeptorBO.GetByManprocId(debtor_manproc_id, Nothing).Deptor(0)
-        Dim debtorContainer As DebtorPhysicalModel = Nothing
+        Dim debtorContainer As DebtorPhysicalModelToLoad = Nothing
         Try
-            debtorContainer = JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(GetDataField(debtor_dep, "json"))
+            debtorContainer = JsonConvert.DeserializeObject(Of DebtorPhysicalModelToLoad)(GetDataField(debtor_dep, "json"))
             ' If reading the stored data fails, spouses stays empty and selection is disabled
             ' below.
             spouses = debtorContainer.spouses

@@ -1074,9 +1074,9 @@ Namespace Assembly.Views
             ' Any error from opening the site is returned to the page as a ResultOrError carrying
             ' the message, not thrown into script.
             If String.IsNullOrEmpty(ex) Then
-                Return jsonSerializer.Serialize(New ResultHolder(Of Boolean)(True))
+                Return jsonSerializer.Serialize(New App.Interop.ResultHolder(Of Boolean)(True))
             Else
-                Return jsonSerializer.Serialize(New ResultOrError(Of Boolean, String)(False, ex))
+                Return jsonSerializer.Serialize(New App.Messaging.ResultOrError(Of Boolean, String)(False, ex))
             End If
         End Function
 

@@ -11,7 +11,7 @@ Public Partial Class UCMainDebtorProps
         ' Statistics are sent before the dialog opens, so they are recorded even if the dialog is
         ' cancelled.
         Total.DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.ManagerProcedureListResults_DebtorGeneral, Nothing)
-        Dim form = New DebtorEditorDialog(Me.CurrentState.ManProcId)
+        Dim form = New DebtorForm(Me.CurrentState.ManProcId)
         form.ShowDialog()
 
         ' The list refreshes only on OK, while analytics are sent whatever the result.
@@ -20,7 +20,7 @@ Public Partial Class UCMainDebtorProps
         AMA.Analytics.GoogleAnalytics.Instance().SendAction("Должник", "Click", "Верхняя панель")
     End Sub
 
-    Private Sub RefreshControls(ByVal form As DebtorEditorDialog)
+    Private Sub RefreshControls(ByVal form As DebtorForm)
         ' The dialog reports a Windows Forms DialogResult, so it is compared with that enum.
         If form.DialogResult = System.Windows.Forms.DialogResult.OK Then
             CType(AMABaseController.Instance, MainController).DoCommand("RefreshProcedureList")

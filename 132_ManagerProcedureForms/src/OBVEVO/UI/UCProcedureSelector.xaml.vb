@@ -169,7 +169,7 @@ Partial Public Class UCProcedureSelector
 
                 Select Case postRegisterForm.PendingAction
                     Case "ShowDebtorProperty"
-                        Dim f3 = New DebtorEditorDialog(selectedProcedure.ManagerProcedure(0).manproc_id)
+                        Dim f3 = New DebtorForm(selectedProcedure.ManagerProcedure(0).manproc_id)
                         f3.ShowDialog()
                     Case "ShowPacketGenerate"
                         Dim currentViewForm As Form = Nothing

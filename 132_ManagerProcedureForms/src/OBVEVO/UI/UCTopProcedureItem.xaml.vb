@@ -65,7 +65,7 @@ Partial Public Class UCTopProcedureItem
                 Select Case regres.PendingAction
 
                     Case "ShowDebtorProperty"
-                        Dim f As New DebtorEditorDialog(managerProcedureDS.ManagerProcedure.Item(0).manproc_id)
+                        Dim f As New DebtorForm(managerProcedureDS.ManagerProcedure.Item(0).manproc_id)
                         f.ShowDialog()
 
                     Case "ShowPacketGenerate"
