@@ -313,6 +313,75 @@ namespace GARTARO.AutomationEFRSB.Controllers
       efrsbDemandDAO.MoveDemandOnAnotherItem(oldItemId, newItemId, manProcId, itemType, tr);
     }
 
+
+    #endregion
+
+    #region Creditor claim
+
+    /// <summary>
+    /// Gives a creditor claim its two demands (claim received, claim registered) unless a demand of
+    /// item type CreditorClaim already exists for the claim in this procedure.
+    /// </summary>
+    public static void CreateEfrsbDemandIfNotExist(Guid manProcId, Guid debtorId, CreditorRegistryDS.CreditorClaimRow claimRow)
+    {
+      EfrsbDemandDAO efrsbDemandDAO = new EfrsbDemandDAO(DB.g_Connection);
+      EfrsbDemandDS existing = efrsbDemandDAO.DoSelectCommandByManProcIditemIdAndItemType(
+        manProcId, claimRow.claim_id, (short)GARTARO.EFRSB.DB.Models.ItemType.CreditorClaim);
+      if (existing.EfrsbDemand.Any())
+        return;
+      EfrsbDemandDS ds = new EfrsbDemandDS();
+      AddCreditorClaimDemandRow(ds, manProcId, debtorId, claimRow, false);
+      AddCreditorClaimDemandRow(ds, manProcId, debtorId, claimRow, true);
+      efrsbDemandDAO.DoInsertCommand(ds);
+    }
+
+    /// <summary>
+    /// Dates as in DataAboutMessageEfrsbController.SetDatesByCreditorClaim: the receipt date for the
+    /// received claim, the inclusion date for the registered one; a missing date leaves both unset.
+    /// </summary>
+    private static void AddCreditorClaimDemandRow(EfrsbDemandDS ds, Guid manProcId, Guid debtorId,
+                                                  CreditorRegistryDS.CreditorClaimRow claimRow, bool isCreditorsDemandRegistered)
+    {
+      EfrsbDemandDS.EfrsbDemandRow row = ds.EfrsbDemand.NewEfrsbDemandRow();
+      row.id = Guid.NewGuid();
+      row.manager_procedure_id = manProcId;
+      row.debtor_id = debtorId;
+      row.item_id = claimRow.claim_id;
+      row.message_type = (short)(isCreditorsDemandRegistered ? MessageType.CreditorsDemandRegistered : MessageType.ReceivingCreditorDemand2);
+      row.message_arbitral_decree_type = (short)ArbitralDecreeType.None;
+      row.item_type = (short)GARTARO.EFRSB.DB.Models.ItemType.CreditorClaim;
+      bool hasDate = isCreditorsDemandRegistered ? !claimRow.Isdate_inNull() : !claimRow.Isreceipt_dateNull();
+      if (hasDate)
+      {
+        row.date_need_occurrence = isCreditorsDemandRegistered ? claimRow.date_in : claimRow.receipt_date;
+        row.date_estimated = DataAboutMessageEfrsbController.GetEstimatedDate(row.date_need_occurrence,
+                                                                              DataAboutMessageEfrsbController.FIVE_WORKING_DAYS);
+      }
+      ds.EfrsbDemand.AddEfrsbDemandRow(row);
+    }
+
+    /// <summary>
+    /// Writes a copy of every demand of ds for another claim: same values, new ids, item newItemId.
+    /// A null or empty ds writes nothing.
+    /// </summary>
+    public static void CopyEfrsbDemandForNewItemInDB(EfrsbDemandDS ds, Guid newItemId)
+    {
+      if (ds == null || !ds.EfrsbDemand.Any())
+        return;
+      EfrsbDemandDS copies = new EfrsbDemandDS();
+      foreach (EfrsbDemandDS.EfrsbDemandRow source in ds.EfrsbDemand)
+      {
+        if (source.RowState == DataRowState.Deleted)
+          continue;
+        EfrsbDemandDS.EfrsbDemandRow copy = copies.EfrsbDemand.NewEfrsbDemandRow();
+        copy.ItemArray = source.ItemArray;
+        copy.id = Guid.NewGuid();
+        copy.item_id = newItemId;
+        copies.EfrsbDemand.AddEfrsbDemandRow(copy);
+      }
+      InsertNewRowInDB(copies, DB.g_Connection);
+    }
+
     #endregion
   }
   public class EfrsbMessageParseHelper

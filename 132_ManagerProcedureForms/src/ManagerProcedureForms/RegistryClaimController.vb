@@ -630,7 +630,7 @@ Namespace ManagerProcedureForms
                     ' rows included.
                     For Each row As CreditorRegistryDS.CreditorClaimRow In AMAState.SelectedRows
                         CreditorClaimBO.MoveDraftToOtherQueue(row, DestinationQueue, DestinationPart, AMAState.ManProcId, AMAState.MainForm, RootGuid)
-                        EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, row)
+                        GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, row)
                         ' Co-creditor rows follow each selected row into the same queue and part.
                         If Not row.Isclaim_group_idNull Then
 
@@ -638,7 +638,7 @@ Namespace ManagerProcedureForms
 
                             For Each itemClaimRow As CreditorRegistryDS.CreditorClaimRow In lCreditorClaims.CreditorClaim
                                 CreditorClaimBO.MoveDraftToOtherQueue(itemClaimRow, DestinationQueue, DestinationPart, AMAState.ManProcId, AMAState.MainForm, RootGuid)
-                                EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, itemClaimRow)
+                                GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, itemClaimRow)
                             Next
                         End If
                     Next
@@ -784,7 +784,7 @@ Namespace ManagerProcedureForms
             If OBVEVO.Common.Alert.YesNo(AMAState.MainForm, addMessage) Then
                 CreditorClaimBO.MoveToFirstQueue(ClaimRow)
 
-                EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
+                GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
 
                 ' Statistics are sent once, for the main row, before group members are moved.
                 CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ClaimRegistration_MovedToOtherQueue, Nothing)
@@ -795,7 +795,7 @@ Namespace ManagerProcedureForms
                     Dim groupClaims As CreditorRegistryDS = CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
                     For Each itemCreditorClaimRow As CreditorRegistryDS.CreditorClaimRow In groupClaims.CreditorClaim
                         CreditorClaimBO.MoveToFirstQueue(itemCreditorClaimRow)
-                        EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, itemCreditorClaimRow)
+                        GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, itemCreditorClaimRow)
                     Next
                 End If
                 DoCommand("Refresh")
@@ -827,7 +827,7 @@ Namespace ManagerProcedureForms
             If OBVEVO.Common.Alert.YesNo(AMAState.MainForm, addMessage) Then
                 CreditorClaimBO.MoveToSecondQueue(ClaimRow)
 
-                EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
+                GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
 
                 CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ClaimRegistration_MovedToOtherQueue, Nothing)
 
@@ -835,7 +835,7 @@ Namespace ManagerProcedureForms
                     Dim groupClaims As CreditorRegistryDS = CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
                     For Each itemCreditorClaimRow As CreditorRegistryDS.CreditorClaimRow In groupClaims.CreditorClaim
                         CreditorClaimBO.MoveToSecondQueue(itemCreditorClaimRow)
-                        EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, itemCreditorClaimRow)
+                        GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, itemCreditorClaimRow)
                     Next
                 End If
                 DoCommand("Refresh")
@@ -928,7 +928,7 @@ Namespace ManagerProcedureForms
                     ' group prompt leaves it moved and the other records in place.
                     ClaimMoved = CreditorClaimBO.MoveClaimToOtherPart(ClaimRow, AMAState.ManProcId, queue, OC._selectedPart, quotaNumStart, quotaNumEnd, SuperClaimNewId)
 
-                    EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
+                    GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
 
                     CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ClaimRegistration_MovedToOtherQueue, Nothing)
 
@@ -941,7 +941,7 @@ Namespace ManagerProcedureForms
                                 If CreditorClaimBO.MoveClaimToOtherPart(itemClaimrow, AMAState.ManProcId, queue, OC._selectedPart, quotaNumStart, quotaNumEnd, SuperClaimNewId) Then
                                     ClaimMoved = True
                                 End If
-                                EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, itemClaimrow)
+                                GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, itemClaimrow)
                             Next
                         End If
                     End If

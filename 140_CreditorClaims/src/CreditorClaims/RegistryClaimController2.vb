@@ -628,7 +628,7 @@ Namespace CreditorClaims
                     For Each row As CreditorClaimRow In AMAState.SelectedRows
                         CreditorClaimBO.MoveDraftToOtherQueue(row, queue, part, AMAState.ManProcId,
                                                               AMAState.MainForm, claimCreditorGroup)
-                        EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, row)
+                        GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, row)
 
                         ' Co-creditors of each grouped row are moved with it, without a separate
                         ' confirmation.
@@ -637,7 +637,7 @@ Namespace CreditorClaims
                                 For Each associRow As CreditorClaimRow In .CreditorClaim
                                     CreditorClaimBO.MoveDraftToOtherQueue(associRow, queue, part, AMAState.ManProcId,
                                                                           AMAState.MainForm, claimCreditorGroup)
-                                    EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId,
+                                    GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId,
                                                                                       AMAState.DebtorID, associRow)
                                 Next
                             End With
@@ -795,7 +795,7 @@ Namespace CreditorClaims
             End If
             If Alert.YesNo(AMAState.MainForm, msg) Then
                 CreditorClaimBO.MoveToFirstQueue(ClaimRow)
-                EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
+                GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
                 ' Statistic section 152 is sent once per move, regardless of how many co-creditor
                 ' rows follow.
                 AMABaseController.Instance.DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
@@ -803,7 +803,7 @@ Namespace CreditorClaims
                     With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
                         For Each associRow As CreditorClaimRow In .CreditorClaim
                             CreditorClaimBO.MoveToFirstQueue(associRow)
-                            EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID,
+                            GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID,
                                                                               associRow)
                         Next
                     End With
@@ -829,13 +829,13 @@ Namespace CreditorClaims
             End If
             If Alert.YesNo(AMAState.MainForm, msg) Then
                 CreditorClaimBO.MoveToSecondQueue(ClaimRow)
-                EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
+                GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
                 AMABaseController.Instance.DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
                 If ClaimRow.Isclaim_group_idNull = False Then
                     With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
                         For Each associRow As CreditorClaimRow In .CreditorClaim
                             CreditorClaimBO.MoveToSecondQueue(associRow)
-                            EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID,
+                            GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID,
                                                                               associRow)
                         Next
                     End With
@@ -932,7 +932,7 @@ Namespace CreditorClaims
                         CreditorClaimBO.MoveClaimToOtherPart(ClaimRow, AMAState.ManProcId, queue, frm.SelectedPart, account_recording_id,
                                                              child_registry_number,
                                                              child_claim_id0)
-                    EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
+                    GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
                     AMABaseController.Instance.DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
                     If ClaimRow.Isclaim_group_idNull = False Then
                         With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
@@ -945,7 +945,7 @@ Namespace CreditorClaims
                                                                             account_recording_id,
                                                                             child_registry_number, child_claim_id0) Then _
                                         enus = True
-                                    EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId,
+                                    GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId,
                                                                                       AMAState.DebtorID, associRow)
                                 Next
                             End If
