@@ -36,7 +36,7 @@ namespace OBVEVO.Common.CS.UI.Grids
         /// </summary>
         public int DefaultVisibleIndex=-1;
 
-        public ColumnInfo(string fieldName, string title, int width, bool readOnly, bool visible)
+        public ColumnInfo(string fieldName, string title = "", int width = 100, bool readOnly = true, bool visible = false)
         {
             this.FieldName = fieldName;
             this.Title = title;
@@ -73,7 +73,7 @@ namespace OBVEVO.Common.CS.UI.Grids
             this.ColumnType = type;
             this.DefaultVisibleIndex = defvisind;
         }
-        public ColumnInfo(string fieldName, string title, int width, bool readOnly, bool visible, Xceed.Grid.SortDirection sortdir, int sortindex)
+        public ColumnInfo(string fieldName, string title, int width, bool readOnly, bool visible, Xceed.Grid.SortDirection sortdir, int sortindex = 0)
         {
             this.FieldName = fieldName;
             this.Title = title;
@@ -94,7 +94,7 @@ namespace OBVEVO.Common.CS.UI.Grids
             this.SortIndex = sortindex;
             this.DefaultVisibleIndex = defvisind;
         }
-        public ColumnInfo(string fieldName, string title, int width, bool readOnly, bool visible, GridColumnTypes type, Xceed.Grid.SortDirection sortdir, int sortindex)
+        public ColumnInfo(string fieldName, string title, int width, bool readOnly, bool visible, GridColumnTypes type = default(GridColumnTypes), Xceed.Grid.SortDirection sortdir = default(Xceed.Grid.SortDirection), int sortindex = 0)
         {
             this.FieldName = fieldName;
             this.Title = title;
