@@ -49,23 +49,23 @@ Namespace BackgroundTasks
             If addReportRespLetter Then
                 ' The response letter is created before generation, so it exists even when
                 ' generation yields no file.
-                dataPackage = DocumentArchiver.CreateReportResponseLetter(assport, reditorClaim, isEmptyAmPackage, documentRow, TaskShedularID, tSpouseFolder,
+                dataPackage = App.Interop.DocumentGenerationHelper.PacketRequest(assport, reditorClaim, isEmptyAmPackage, documentRow, TaskShedularID, tSpouseFolder,
                                                                           ownerForm)
             End If
 
             Dim generateFileName As String
 
             'Создаем папку ответа контрагента при необходимости
-            DocumentArchiver.CreateNewContactFolder(assport, ds, generateAllInOneFile, Nothing)
+            App.Interop.DocumentGenerationHelper.FillInternalDs(assport, ds, generateAllInOneFile, Nothing)
             'генерация документа
             ' Перед генерацией устанавливаем для DM сведения о конкретной задаче
-            DocumentArchiver.prepareDataToGenerate(assport, reditorClaim, TaskShedularID, templateID, procedureID, bookmarkGroup, sBookmarkKey, mainContactBankCard)
+            App.Interop.DocumentGenerationHelper.PrepareGenerator(assport, reditorClaim, TaskShedularID, templateID, procedureID, bookmarkGroup, sBookmarkKey, mainContactBankCard)
 
             generateFileName = GenerationBO.GenerateDocument2(documentRow, reditorClaim, assport.paramCache.Props, "",
                                                               "", Nothing)
 
             ' Runs after generation regardless of whether a file was produced.
-            DocumentArchiver.setDataToDm(assport, mainContactCategoryName)
+            App.Interop.DocumentGenerationHelper.ReleaseGenerator(assport, mainContactCategoryName)
 
             ' An empty file name skips copying, archiving and opening entirely.
             If Not [String].IsNullOrEmpty(generateFileName) Then
@@ -78,11 +78,11 @@ Namespace BackgroundTasks
 
                 If OBVEVO.Common.Settings.Instance.SaveDocumentInDocumentArchive Then
 
-                    Dim attachmentID = DocumentArchiver.attachDocumentToProcedure(reditorClaim, documentRow, documentID, generateFileName, ownerForm)
+                    Dim attachmentID = App.Interop.DocumentGenerationHelper.ArchiveDocument(reditorClaim, documentRow, documentID, generateFileName, ownerForm)
                     ' The letter is linked only when one was requested and the attachment produced
                     ' a non-empty ID.
                     If dataPackage IsNot Nothing AndAlso attachmentID <> Guid.Empty Then
-                        DocumentArchiver.UseReportResponseContactToDoc(dataPackage, attachmentID)
+                        App.Interop.DocumentGenerationHelper.RelatePacketRequestDocumentAndDocArchiveDocument(dataPackage, attachmentID)
                     End If
                 End If
 
@@ -119,13 +119,13 @@ Namespace BackgroundTasks
             Dim documentRow = OBVEVO.Data.BO.DocumentBO.GetRowById(templateID)
 
             'Создаем папки ответа крионтрагентов при необходимости
-            DocumentArchiver.CreateNewContactFolder(assport, ds, generateAllInOneFile, dtContacts)
+            App.Interop.DocumentGenerationHelper.FillInternalDs(assport, ds, generateAllInOneFile, dtContacts)
             ' Must run before the letters and generation so the data manager holds this task's
             ' data.
-            DocumentArchiver.prepareDataToGenerate(assport, reditorClaim, TaskShedularID, templateID, "")
+            App.Interop.DocumentGenerationHelper.PrepareGenerator(assport, reditorClaim, TaskShedularID, templateID, "")
             Dim dataPackage As IEnumerable(Of ActionEditForm.MailOutResult) = Nothing
             If addReportRespLetter Then
-                dataPackage = DocumentArchiver.CreateReportResponseLetter(assport, reditorClaim, isEmptyAmPackage, dtContacts,
+                dataPackage = App.Interop.DocumentGenerationHelper.PacketRequest(assport, reditorClaim, isEmptyAmPackage, dtContacts,
                                                                           tSpouseFolder, documentRow,
                                                                           _bankCardNums, bLoadPartner,
                                                                           isPrintBankCard, printCategoryName, printAllContacts, ownerForm)
@@ -136,14 +136,14 @@ Namespace BackgroundTasks
             If generateFileNames IsNot Nothing AndAlso generateFileNames.Any() Then
                 If OBVEVO.Common.Settings.Instance.SaveDocumentInDocumentArchive Then
                     For i As Integer = 0 To generateFileNames.Count - 1
-                        Dim attachmentID = DocumentArchiver.attachDocumentToProcedure(reditorClaim, documentRow, documentID,
+                        Dim attachmentID = App.Interop.DocumentGenerationHelper.ArchiveDocument(reditorClaim, documentRow, documentID,
                                                                                       generateFileNames(i), ownerForm)
                         ' Letters are paired with generated files by position only, so the i-th
                         ' letter is linked to the i-th attachment. Files beyond the number of
                         ' letters are still attached but get no letter link, and a failed
                         ' attachment (an empty Guid) is never linked.
                         If attachmentID <> Guid.Empty AndAlso dataPackage IsNot Nothing AndAlso dataPackage.Any() AndAlso dataPackage.Count - 1 >= i Then
-                            DocumentArchiver.UseReportResponseContactToDoc(dataPackage(i), attachmentID)
+                            App.Interop.DocumentGenerationHelper.RelatePacketRequestDocumentAndDocArchiveDocument(dataPackage(i), attachmentID)
                         End If
                     Next
                 End If
@@ -154,7 +154,7 @@ Namespace BackgroundTasks
                     Dim bigWordDocument As String
                     bigWordDocument = ComBO.MoreWordInSingle(
                         GeneratorUtil.GenerateTmpFileName(GenerationBO.GetDocumentName(documentRow.name, (String.Empty)),
-                                                          True, GeneratorUtil.FileExtension.docx),
+                                                          True, GeneratorUtil.FileExtension.Doc),
                         New ArrayList(generateFileNames))
                     ' The list is replaced by a single-item list, so the copy and open loops below
                     ' handle just the merged file.
@@ -205,21 +205,21 @@ Namespace BackgroundTasks
             Dim generateFileName As String
 
             'Создаем папку ответа контрагента при необходимости
-            DocumentArchiver.CreateNewContactFolder(assport, ds, generateAllInOneFile, Nothing)
+            App.Interop.DocumentGenerationHelper.FillInternalDs(assport, ds, generateAllInOneFile, Nothing)
             ' Unlike the other methods, the task, template and procedure IDs here come from
             ' reditorClaim, not from parameters.
-            DocumentArchiver.prepareDataToGenerate(assport, reditorClaim, reditorClaim.ManProcID, reditorClaim.DocumentID,
+            App.Interop.DocumentGenerationHelper.PrepareGenerator(assport, reditorClaim, reditorClaim.ManProcID, reditorClaim.DocumentID,
                                                    reditorClaim.ProcedureID, bookmarkGroup, sBookmarkKey, "")
             Dim dataPackage As ActionEditForm.MailOutResult = Nothing
             If addReportRespLetter Then
-                dataPackage = DocumentArchiver.CreateReportResponseLetter(assport, reditorClaim, isEmptyAmPackage, ownerForm)
+                dataPackage = App.Interop.DocumentGenerationHelper.CreateReportResponseLetter(assport, reditorClaim, isEmptyAmPackage, ownerForm)
             End If
 
             ' Merges the already generated documentFiles into one file under the template's name.
             ' It uses documentTitles and onByConfig, and fileName when given.
             generateFileName = GenerationBO.GenerateMoreInSingleDocument2(documentRow.name, documentFiles, documentTitles, onByConfig, fileName)
 
-            DocumentArchiver.setDataToDm(assport, mainContactCategoryName)
+            App.Interop.DocumentGenerationHelper.ReleaseGenerator(assport, mainContactCategoryName)
 
             If Not [String].IsNullOrEmpty(generateFileName) Then
                 ' The file is copied before archiving here too, so the archive receives the
@@ -230,9 +230,9 @@ Namespace BackgroundTasks
                 End If
 
                 If OBVEVO.Common.Settings.Instance.SaveDocumentInDocumentArchive Then
-                    Dim attachmentID = DocumentArchiver.attachDocumentToProcedure(reditorClaim, documentRow, documentID, generateFileName, ownerForm)
+                    Dim attachmentID = App.Interop.DocumentGenerationHelper.ArchiveDocument(reditorClaim, documentRow, documentID, generateFileName, ownerForm)
                     If dataPackage IsNot Nothing AndAlso attachmentID <> Guid.Empty Then
-                        DocumentArchiver.UseReportResponseContactToDoc(dataPackage, attachmentID)
+                        App.Interop.DocumentGenerationHelper.RelatePacketRequestDocumentAndDocArchiveDocument(dataPackage, attachmentID)
                     End If
                 End If
 
