@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using GARTARO.AutomationEFRSB.Controllers;
 using GARTARO.EFRSB.DB.Datasets;
 using GARTARO.EFRSB.DB.Models;
@@ -73,5 +74,27 @@ public class EfrsbDemandTests : IDisposable
         Assert.Equal(meeting.assembly_id, demand.item_id);
         Assert.Equal(new DateTime(2024, 5, 14), demand.date_estimated);
         Assert.Equal(new DateTime(2024, 4, 1), demand.date_need_occurrence);
+    }
+
+    [Fact]
+    public void ClaimMovedInTheRegistryGetsItsReceivedAndRegisteredNoticesOnce()
+    {
+        var claim = new CreditorRegistryDS().CreditorClaim.NewCreditorClaimRow();
+        claim.claim_id = Guid.NewGuid();
+        claim.receipt_date = new DateTime(2024, 3, 4);
+        claim.date_in = new DateTime(2024, 3, 11);
+
+        EfrsbDemandController.CreateEfrsbDemandIfNotExist(ManProc, Debtor, claim);
+        EfrsbDemandController.CreateEfrsbDemandIfNotExist(ManProc, Debtor, claim);
+
+        var demands = new GARTARO.EFRSB.DB.DAO.EfrsbDemandDAO(DB.g_Connection)
+            .DoSelectCommandByManProcIditemIdAndItemType(ManProc, claim.claim_id, (short)ItemType.CreditorClaim).EfrsbDemand;
+        Assert.Equal(2, demands.Count);
+        var received = demands.Single(d => d.message_type == (short)MessageType.ReceivingCreditorDemand2);
+        var registered = demands.Single(d => d.message_type == (short)MessageType.CreditorsDemandRegistered);
+        Assert.Equal(claim.receipt_date, received.date_need_occurrence);
+        Assert.Equal(claim.date_in, registered.date_need_occurrence);
+        Assert.True(received.date_estimated > received.date_need_occurrence);
+        Assert.Equal(Debtor, registered.debtor_id);
     }
 }
