@@ -191,11 +191,11 @@ Public Class CalendarActionHandler
         ElseIf WorkersForAnalyzeDeals.Contains(workId) Then
             'Определяем тип анализа в зависимости от Id работы
             Dim index As Integer = Array.IndexOf(WorkersForAnalyzeDeals, workId)
-            Dim typeAnalyze As TypeWorkerPacketRequest = TypeWorkerPacketRequest.Standart
+            Dim typeAnalyze As TypeWorkerPacketRequest = TypeWorkerPacketRequest.Notification
             ' Example: workId 10357 is at index 3, so index = 2 is false and NoRecomendations is
             ' used. Indexes 0 and 1 keep Standart.
             If index > 1 Then
-                typeAnalyze = If(index = 2, TypeWorkerPacketRequest.Recomendations, TypeWorkerPacketRequest.NoRecomendations)
+                typeAnalyze = If(index = 2, TypeWorkerPacketRequest.T8, TypeWorkerPacketRequest.T8a)
             End If
             Dim dealsFrm = New WorkerPacketRequestForm(cal_group_title.DebtorID, cal_group_title.ManProcId, typeAnalyze)
             dealsFrm.ShowDialog(cal_group_title.MainForm)
