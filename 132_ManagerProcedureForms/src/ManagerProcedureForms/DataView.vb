@@ -24,7 +24,7 @@ Namespace ManagerProcedureForms
     End Function
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
-      Return New BuildingObjectDialog(Me.ManProcId, Guid.Empty)
+      Return New BuildingPropertiesForm(Me.ManProcId, Guid.Empty)
     End Function
 
   End Class
@@ -368,7 +368,7 @@ Namespace ManagerProcedureForms
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
       ' The dialog receives the debtor's accounts as loaded at the moment it is opened.
-      Return New BankAccountDialog(
+      Return New DeptorAccountForm(
         Me.DeptorID,
         OBVEVO.Data.BO.DeptorAccountBO.GetByDeptorId(DeptorID),
         Nothing,

@@ -53,13 +53,13 @@ Namespace ManagerProcedureForms
 
         Public Function OpenDeptorProps(owner As Form, Optional debtorFio As String = "") As DeptorDS.DeptorRow Implements ILivingWageBridge.OpenDeptorProps
             'Открытие формы с данными о должнике
-            Dim frm As DebtorPropsForm
+            Dim frm As DebtorForm
             If Not String.IsNullOrEmpty(debtorFio) Then
                 ' The form is opened for the procedure document, but the returned row is reloaded
                 ' by _debtorID.
-                frm = New DebtorPropsForm(_sonDoc, debtorFio)
+                frm = New DebtorForm(_sonDoc, debtorFio)
             Else
-                frm = New DebtorPropsForm(_sonDoc)
+                frm = New DebtorForm(_sonDoc)
             End If
 
             Using frm

@@ -679,7 +679,7 @@ Public Class OutcomeForm
     End Sub
 
     Public Function NewBankAccount() As Boolean Implements IAccountTransactionOutcome.NewBankAccount
-        Dim accAdd = New BankAccountDialog(
+        Dim accAdd = New DeptorAccountForm(
         CurrentState.DebtorID,
         DeptorAccountBO.GetByDeptorId(CurrentState.DebtorID, Nothing),
         Nothing,

@@ -20,7 +20,7 @@ Public Class PrepareBridge
     Public Shared Logger As log4net.ILog = log4net.LogManager.GetLogger(GetType(PrepareBridge))
     Public Function OpenDebtorProps(ByVal sonDoc As Guid) As String Implements IFedresursMessagePrepareBridge.OpenDebtorProps
         Try
-            Dim propsForm As New DebtorPropsForm(sonDoc)
+            Dim propsForm As New DebtorForm(sonDoc)
             If (propsForm.ShowDialog() = DialogResult.OK) Then
                 ' The procedure type is read from the stored procedure row after the dialog
                 ' closes. ManagerProcedure(0) throws if no row exists for sonDoc, and the Catch
@@ -40,7 +40,7 @@ Public Class PrepareBridge
     End Function
     Public Function OpenDebtorProps(ByVal sonDoc As Guid, ByVal ManagerProcedureListDataTable As String) As String Implements IFedresursMessagePrepareBridge.OpenDebtorProps
         Try
-            Dim propsForm As New DebtorPropsForm(sonDoc, ManagerProcedureListDataTable)
+            Dim propsForm As New DebtorForm(sonDoc, ManagerProcedureListDataTable)
             If (propsForm.ShowDialog() = DialogResult.OK) Then
                 Dim procId As Guid = DBCommon.GetProcedureType(BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0).procedure_id, Nothing)
                 Dim procedureTypeLocal As String = DBCommon.GetShortCurrentProcedureName(procId)
