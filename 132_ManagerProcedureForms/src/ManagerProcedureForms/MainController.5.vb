@@ -451,7 +451,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowProcedureSettings()
-        Dim frmRules As New ProcedureSettingsForm(AMAState.ManProcId, CreditorClaims.WorkspaceState.CurrentManagerId)
+        Dim frmRules As New CourtDocumentsForm(AMAState.ManProcId, CreditorClaims.WorkspaceState.CurrentManagerId)
         frmRules.ShowDialog()
         'Обновляем всё
         Me.DoCommand("Refresh")

@@ -542,7 +542,7 @@ Partial Public Class MainController
         ' With no accounts in the procedure, an account must be created first. The claim dialog
         ' opens only if that creation returns OK.
         If BO.AccountBO.GetAll(AMAState.ManProcId, Nothing, Nothing).Account.Count = 0 Then
-            Dim accountDialog = New AccountCreationDialog(Guid.Empty, AMAState.ManProcId)
+            Dim accountDialog = New AccountGroupForm2(Guid.Empty, AMAState.ManProcId)
             If accountDialog.ShowDialog(AMAState.MainForm) = DialogResult.OK Then
                 ShowCreditorClaimDialog(withClaim, markAllExists, markAllExcludeBills)
                 Return

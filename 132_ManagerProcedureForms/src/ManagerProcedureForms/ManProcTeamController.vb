@@ -46,7 +46,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Public Function AddNewManProcTeam() As String Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).AddNewManProcTeam
-            Dim dialog = New ManProcTeamDialog(ManProc.manproc_id, Guid.Empty)
+            Dim dialog = New ProcedureTeamPropsForm(ManProc.manproc_id, Guid.Empty)
             Dim screenName = "Свойства привлеченного специалиста — Новый"
             OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(screenName)
             Dim teamItem = New ManProcTeamItem()
@@ -55,7 +55,7 @@ Namespace ManagerProcedureForms
             If dialog.DialogResult = DialogResult.OK Then
 
                 ' After OK, the dialog's dataset holds the saved row at index 0.
-                Dim teamRow = dialog.ipv.ManagerProcedureTeam(0)
+                Dim teamRow = dialog._savedTeamData.ManagerProcedureTeam(0)
 
                 Return JsonConvert.SerializeObject(ToTeamItem(teamRow))
             Else
@@ -67,7 +67,7 @@ Namespace ManagerProcedureForms
         Public Function EditManProcTeam(teamId As String) As String Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).EditManProcTeam
             ' teamId must be a GUID string. Otherwise the constructor throws, and nothing here
             ' catches it.
-            Dim dialog = New ManProcTeamDialog(ManProc.manproc_id, New Guid(teamId))
+            Dim dialog = New ProcedureTeamPropsForm(ManProc.manproc_id, New Guid(teamId))
 
             Dim teamItem = New ManProcTeamItem()
 
@@ -75,7 +75,7 @@ Namespace ManagerProcedureForms
 
             If dialog.DialogResult = DialogResult.OK Then
 
-                Dim teamRow = dialog.ipv.ManagerProcedureTeam(0)
+                Dim teamRow = dialog._savedTeamData.ManagerProcedureTeam(0)
 
                 Return JsonConvert.SerializeObject(ToTeamItem(teamRow))
             Else

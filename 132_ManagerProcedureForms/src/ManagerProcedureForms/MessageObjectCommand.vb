@@ -321,7 +321,7 @@ Namespace ManagerProcedureForms
 
             Dim accountRow As OBVEVO.Data.AccountDS.AccountRow = accountDs.Account.Item(0)
 
-            Dim accountForm As New AccountCreationDialog(accountId, accountRow.manproc_id)
+            Dim accountForm As New AccountGroupForm2(accountId, accountRow.manproc_id)
             accountForm.ShowDialog(_mainForm)
         End Sub
 

@@ -71,7 +71,7 @@ Namespace ManagerProcedureForms
 
         Public Sub OpenCourtDocumentForm(manProcId As Guid, courtDocumentId As Guid) Implements IModuleRosaBridge.OpenCourtDocumentForm
             ' Shown without an owner; the dialog result is not checked.
-            Using fm As New ProcedureSettingsForm(manProcId, courtDocumentId)
+            Using fm As New CourtDocumentsForm(manProcId, courtDocumentId)
                 fm.ShowDialog()
             End Using
 
