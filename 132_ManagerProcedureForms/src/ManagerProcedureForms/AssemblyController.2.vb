@@ -99,13 +99,13 @@ Namespace ManagerProcedureForms
                     Dim isBuilder = BO.DeptorBO.IsBuilder(deptor)
                     ' Builder debtors get Building meetings and all others get Usually. IIf
                     ' returns Object, which is why CType is needed.
-                    AssemblyType = CType(IIf(isBuilder, AssemblyType.Building, AssemblyType.Usually), AssemblyType)
+                    AssemblyType = CType(IIf(isBuilder, AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType)
                 Case "AssemblyCommitteeCreditorSection"
-                    AssemblyType = AssemblyType.CommCred
+                    AssemblyType = AssemblyType.Committee
                 Case "AssemblyWorkerSection"
-                    AssemblyType = AssemblyType.Worker
+                    AssemblyType = AssemblyType.Workers
                 Case "AssemblyDevelopers"
-                    AssemblyType = AssemblyType.DeveloperOfProjectDocumentation
+                    AssemblyType = AssemblyType.Builders
             End Select
             _log.WarnFormat("AssemblyController - закончили выполнение GetAssemblyType")
             ' A section matching none of the cases leaves AssemblyType unchanged, so the result
@@ -122,16 +122,16 @@ Namespace ManagerProcedureForms
             Dim dt As DataTable
             If AMAState.IsBuilderDeptor Then
                 _log.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - начали получать собрания по типу и процедуре - застройщик")
-                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Building)
+                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.BuilderCreditors)
                 _log.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - закончили получать собрания по типу и процедуре - застройщик")
             Else
                 _log.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - начали получать собрания по типу и процедуре - обычный")
-                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Usually)
+                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Creditors)
                 _log.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - закончили получать собрания по типу и процедуре - обычный")
             End If
 
             _log.WarnFormat("AssemblyController внутри GetCommCreditorsFromAssemblies - начали получать собрания по типу и процедуре  - КК")
-            Dim dt1 = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.CommCred)
+            Dim dt1 = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Committee)
             If Not isCurrentMeeting = Guid.Empty Then
                 ' Rows.Find looks the meeting up by the table's primary key. The meeting being
                 ' edited is removed so that it is not taken as its own source of committee
@@ -187,13 +187,13 @@ Namespace ManagerProcedureForms
             ' For worker meetings the first worker meeting row is the source. For any other type,
             ' the source is the first developer meeting whose MeetingBuilding Id equals the Id of
             ' res.MeetingBuilding.
-            If onByConfig = AssemblyType.Worker Then
-                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Worker)
+            If onByConfig = AssemblyType.Workers Then
+                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Workers)
                 ' With no earlier meeting of this type, res is left untouched.
                 If dt.Rows.Count = 0 Then Exit Sub
                 dr2 = JsonConvert.DeserializeObject(Of Meeting)(CStr(dt.Rows(0)("json")))
             Else
-                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.DeveloperOfProjectDocumentation)
+                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Builders)
                 If dt.Rows.Count = 0 Then Exit Sub
                 For Each row As DataRow In dt.Rows
                     Dim dr = JsonConvert.DeserializeObject(Of Meeting)(CStr(row("json")))
@@ -225,7 +225,7 @@ Namespace ManagerProcedureForms
                 ' recipient. Recipients already in res are kept, and a member whose Id is already
                 ' listed is not added twice. For developer meetings the earlier notification list
                 ' replaces the one in res.
-                If onByConfig = AssemblyType.Worker Then
+                If onByConfig = AssemblyType.Workers Then
                     Dim rw = (From c In cc
                               Select ToNotifyMember(c)).ToArray
                     If Not res.NotifyMembers.AnyMembers.Any() Then

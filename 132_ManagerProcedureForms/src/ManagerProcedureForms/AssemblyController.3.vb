@@ -71,14 +71,14 @@ Partial Public Class AssemblyController
         Dim assemblyAdapter = CurrentState.AssemblySourceCache
         ' Committee notices pick a template only by person or company, whether the meeting is
         ' absentee or not.
-        If AssemblyType = OBVEVO.Data.BO.AssemblyType.NotifyCommetteeAssembly Then
+        If AssemblyType = OBVEVO.Data.BO.AssemblyType.Committee Then
             'собыраем док - Уведомление или заседание кропами
             If (DBCommon.ProcedureForPhysical(procedureOrigId)) Then
                 docGuid = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.PhysicalPerson)
             Else
                 docGuid = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.UnPhysicalPerson)
             End If
-        ElseIf AssemblyType = OBVEVO.Data.BO.AssemblyType.NotifyWorkerAssembly Then
+        ElseIf AssemblyType = OBVEVO.Data.BO.AssemblyType.Workers Then
                 ' A procedure type with no matching Case leaves docGuid as Guid.Empty, so the
                 ' check below skips opening the document form.
                 Select Case procedureOrigId
@@ -404,11 +404,11 @@ Partial Public Class AssemblyController
     Private Shared Sub ShowEfrsbStatusWarning(tAssemblyType As OBVEVO.Data.BO.AssemblyType, Optional owner As System.Windows.Forms.IWin32Window = Nothing)
         Dim message As String
         Select Case tAssemblyType
-            Case OBVEVO.Data.BO.AssemblyType.NotifyCommetteeAssembly
+            Case OBVEVO.Data.BO.AssemblyType.Committee
 
                 message = $"Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее заседание комитета кредиторов имело статуc {Chr(34)}Проведено{Chr(34)} или {Chr(34)}Не состоялось{Chr(34)}"
 
-            Case OBVEVO.Data.BO.AssemblyType.NotifyWorkerAssembly
+            Case OBVEVO.Data.BO.AssemblyType.Workers
 
                 message = $"Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее собрание имело статуc {Chr(34)}Проведено{Chr(34)} или {Chr(34)}Не состоялось{Chr(34)}"
 
@@ -424,7 +424,7 @@ Partial Public Class AssemblyController
 
         ' The Done/Incomplete status check is skipped only for absentee committee meetings. Every
         ' other meeting must be held or failed before a result message can be recorded.
-        If tAssemblyAdapter.Type <> OBVEVO.Data.BO.AssemblyType.NotifyCommetteeAssembly OrElse Not tAssemblyAdapter.IsAbsentee Then
+        If tAssemblyAdapter.Type <> OBVEVO.Data.BO.AssemblyType.Committee OrElse Not tAssemblyAdapter.IsAbsentee Then
             If Not tAssemblyAdapter.Done And Not tAssemblyAdapter.Incomplete Then
                 ShowEfrsbStatusWarning(tAssemblyAdapter.Type, AMAState.MainForm)
                 Return Nothing

@@ -183,7 +183,7 @@ Partial Public Class AssemblyController
         If AssemblyType = AssemblyType.FarmAssembly _
            OrElse AssemblyType = AssemblyType.BankruptAssembly _
            OrElse AssemblyType = AssemblyType.SroAssembly _
-           OrElse AssemblyType = AssemblyType.CreditorCommittee Then
+           OrElse AssemblyType = AssemblyType.Committee Then
             If assembly.MeetingKind = "заочное" OrElse assembly.MeetingKind = "электронное" Then
                 currentAssembly.IsAbsentee = True
             Else
@@ -331,7 +331,7 @@ Partial Public Class AssemblyController
 
         ' A committee gets its members from earlier assemblies. For it only the absentee flag is
         ' set; the absentee parameters column is not filled.
-        If AssemblyType = AssemblyType.CreditorCommittee Then
+        If AssemblyType = AssemblyType.Committee Then
             _log.WarnFormat("AssemblyController внутри CreateNewAssembly - получаем данные о составе комитета кредиторов")
             assembly.CommCreditorMembers = GetCommCreditorsFromAssemblies(AMAState.ManProcId, assembly)
             _log.WarnFormat("AssemblyController внутри CreateNewAssembly - получили данные о составе комитета кредиторов")
@@ -389,7 +389,7 @@ Partial Public Class AssemblyController
             _log.WarnFormat("AssemblyController внутри CreateNewAssembly - начали отправку статистики")
             Dim googleAnalytics As New GoogleAnalytics()
             Dim sectionName As String = "Собрание кредиторов"
-            If AssemblyType = AssemblyType.CreditorCommittee Then
+            If AssemblyType = AssemblyType.Committee Then
                 sectionName = "Комитет кредиторов"
             End If
             Dim actionName As String = "Click"
@@ -417,7 +417,7 @@ Partial Public Class AssemblyController
             Else
                 ' Committees use the product release as the label and choose the action by kind.
                 ' Other assembly types send no analytics.
-                If AssemblyType = AssemblyType.CreditorCommittee Then
+                If AssemblyType = AssemblyType.Committee Then
                     label = AppInfo.ProductRelease
                     If assembly.MeetingKind = "электронное" Then
                         actionName = "Cоздание электронного КК"

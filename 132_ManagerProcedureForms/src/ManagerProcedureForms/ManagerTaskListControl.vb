@@ -99,7 +99,7 @@ Namespace ManagerProcedureForms
                                 Dim isPhysical As Boolean = DeptorBO.IsPhysical(deptorRow)
                                 ' A builder debtor uses the builder meeting; every other debtor
                                 ' uses the ordinary one.
-                                Dim currentAssembly As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(New Guid(procedureId), CType(IIf(DeptorBO.IsBuilder(mpRow.deptor_id, Nothing), AssemblyType.Builder, AssemblyType.Ordinary), AssemblyType))
+                                Dim currentAssembly As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(New Guid(procedureId), CType(IIf(DeptorBO.IsBuilder(mpRow.deptor_id, Nothing), AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType))
                                 Dim adapter As New AssemblyAdapter(currentAssembly)
                                 ' Only an individual debtor with an absentee meeting gets the
                                 ' absentee agenda.
@@ -110,7 +110,7 @@ Namespace ManagerProcedureForms
                                 End If
 
                             Case "О_результатах_собрания_кредиторов"
-                                Dim resultAssembly As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(New Guid(procedureId), CType(IIf(DeptorBO.IsBuilder(mpRow.deptor_id, Nothing), AssemblyType.Builder, AssemblyType.Ordinary), AssemblyType))
+                                Dim resultAssembly As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(New Guid(procedureId), CType(IIf(DeptorBO.IsBuilder(mpRow.deptor_id, Nothing), AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType))
                                 message = New AssemblyAdapter(resultAssembly).GetMessageCredClaimResult(mpRow, managerRow, deptorRow)
 
                             Case "Об_инвентаризации"

@@ -1049,11 +1049,11 @@ Namespace ManagerProcedureForms
                     Case "О_собрании_кредиторов"
                         ' A builder debtor uses the Tian assembly type; any other debtor uses
                         ' CreditorsMeeting.
-                        Dim assembly = AssemblyBO.GetCurrentAssemblyDS(mpid, CType(IIf(DeptorBO.IsBuilder(manProc.deptor_id, Nothing), AssemblyType.Tian, AssemblyType.CreditorsMeeting), AssemblyType))
+                        Dim assembly = AssemblyBO.GetCurrentAssemblyDS(mpid, CType(IIf(DeptorBO.IsBuilder(manProc.deptor_id, Nothing), AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType))
                         Global.GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.AssemblyMessage(New Global.GARTARO.Data.CS.CreditorMeeting.AssemblyAdapter(assembly), manProc.manager_id, manProc.procedure_id, manProc.deptor_id, Nothing, outMessage)
 
                     Case "О_результатах_собрания_кредиторов"
-                        Dim assembly = AssemblyBO.GetCurrentAssemblyDS(mpid, CType(IIf(DeptorBO.IsBuilder(manProc.deptor_id, Nothing), AssemblyType.Tian, AssemblyType.CreditorsMeeting), AssemblyType))
+                        Dim assembly = AssemblyBO.GetCurrentAssemblyDS(mpid, CType(IIf(DeptorBO.IsBuilder(manProc.deptor_id, Nothing), AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType))
                         Global.GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.AssemlbyResultMessage(New Global.GARTARO.Data.CS.CreditorMeeting.AssemblyAdapter(assembly), manProc.manager_id, manProc.procedure_id, manProc.deptor_id, Nothing, outMessage)
                     Case Else
                         If MessageBox.Show("Открыть личный кабинет на ЕФРСБ", "Автоматическая отправка сообщения " & taskDescription.Тип.Второстепенный & " не реализована. Открыть личный кабинет на ЕФРСБ?", MessageBoxButtons.YesNo) = DialogResult.Yes Then

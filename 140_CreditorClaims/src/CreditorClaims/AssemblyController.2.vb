@@ -86,13 +86,13 @@ Namespace ManagerProcedureForms
                     Dim deptor = DeptorBO.GetById(AMAState.DebtorID).Deptor(0)
                     Logger.WarnFormat("AssemblyController внутри GetAssemblyType - закончили получать тип должника")
                     Dim isbuilder As Boolean = DeptorBO.IsBuilder(deptor)
-                    AssemblyType = IIf(isbuilder, AssemblyType.Builder, AssemblyType.Creditor)
+                    AssemblyType = IIf(isbuilder, AssemblyType.BuilderCreditors, AssemblyType.Creditors)
                 Case "AssemblyCommitteeCreditorSection"
-                    AssemblyType = AssemblyType.CommCreditor
+                    AssemblyType = AssemblyType.Committee
                 Case "AssemblyWorkerSection"
-                    AssemblyType = AssemblyType.Worker
+                    AssemblyType = AssemblyType.Workers
                 Case "AssemblyDevelopers"
-                    AssemblyType = AssemblyType.VirtualDebtor
+                    AssemblyType = AssemblyType.Builders
             End Select
             Logger.WarnFormat("AssemblyController - закончили выполнение GetAssemblyType")
             ' When the section matches no case, AssemblyType keeps its previous value, and that
@@ -137,14 +137,14 @@ Namespace ManagerProcedureForms
             Dim members As CreditorMember()
             ' Worker meetings take the first worker row. Other types search developer meetings for
             ' the same MeetingBuilding, so selmeeting.MeetingBuilding must be set.
-            If eEfrsbSetting = AssemblyType.Worker Then
-                assemblies = AssemblyBO.GetAssembliesByTypeAndManProcID(manprocID, AssemblyType.Worker)
+            If eEfrsbSetting = AssemblyType.Workers Then
+                assemblies = AssemblyBO.GetAssembliesByTypeAndManProcID(manprocID, AssemblyType.Workers)
                 If assemblies.Rows.Count = 0 Then
                     Return
                 End If
                 msj = JsonConvert.DeserializeObject(Of Meeting)(assemblies.Rows(0)("json"))
             Else
-                assemblies = AssemblyBO.GetAssembliesByTypeAndManProcID(manprocID, AssemblyType.VirtualDebtor)
+                assemblies = AssemblyBO.GetAssembliesByTypeAndManProcID(manprocID, AssemblyType.Builders)
                 If assemblies.Rows.Count = 0 Then
                     Return
                 End If
@@ -176,7 +176,7 @@ Namespace ManagerProcedureForms
                     item.IsChecked = False
                 Next
 
-                If eEfrsbSetting = AssemblyType.Worker Then
+                If eEfrsbSetting = AssemblyType.Workers Then
                     Dim notifiresult = members.Select(AddressOf ToNotifyMember2).ToArray
                     ' For workers, existing recipients are kept and only new Ids are appended.
                     ' Example: existing A, B and source A, C give A, B, C, with A left as it was.

@@ -94,13 +94,13 @@ Namespace ManagerProcedureForms
 
             Dim currAssemblySource As AssemblyAdapter = CurrentState.AssemblySourceCache
 
-            If AssemblyType = BO.AssemblyType.CreditorCollege Then
+            If AssemblyType = BO.AssemblyType.Committee Then
                 If DBCommon.ProcedureForPhysical(procId) Then
                     documentType = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.PhysicalPerson)
                 Else
                     documentType = DBCommon.GetGuid(DBCommon.NotifyCommetteeAssemblyTemplate.UnPhysicalPerson)
                 End If
-            ElseIf AssemblyType = BO.AssemblyType.Debtor Then
+            ElseIf AssemblyType = BO.AssemblyType.Workers Then
                 '1)	После нажатия пользователем кнопки "Печать", если собрание имеет вид "Собрание работников должника" или "Собрание представителей участников должника" в соответствии с номером этапа дела о банкротстве пользователю выводится уведомление. 
                 Select Case procId
                     Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew)
@@ -370,13 +370,13 @@ Namespace ManagerProcedureForms
         Private Shared Sub ShowEfrsbRequirementNotice(tAssemblyType As BO.AssemblyType, Optional troller As IWin32Window = Nothing)
             Dim message As String
             Select Case tAssemblyType
-                Case BO.AssemblyType.CreditorCollege
-                    ' Committee sessions get the wording for a session. Debtor meetings and all
+                Case BO.AssemblyType.Committee
+                    ' Committee sessions get the wording for a session. Workers' meetings and all
                     ' other kinds get the same message about a meeting.
                     message =
                         $"Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее заседание комитета кредиторов имело статуc {ControlChars.Quote}Проведено{ControlChars.Quote} или {ControlChars.Quote}Не состоялось{ControlChars.Quote}"
 
-                Case BO.AssemblyType.Debtor
+                Case BO.AssemblyType.Workers
                     message =
                         $"Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее собрание имело статуc {ControlChars.Quote}Проведено{ControlChars.Quote} или {ControlChars.Quote}Не состоялось{ControlChars.Quote}"
 
@@ -396,7 +396,7 @@ Namespace ManagerProcedureForms
             ' Absentee creditor committee sessions take the empty branch, which skips the status
             ' check. Every other meeting needs Done or Incomplete before its result message can be
             ' edited.
-            If CurrentAssemblyAdapter.Type = BO.AssemblyType.CreditorCollege AndAlso CurrentAssemblyAdapter.IsAbsentee Then
+            If CurrentAssemblyAdapter.Type = BO.AssemblyType.Committee AndAlso CurrentAssemblyAdapter.IsAbsentee Then
             ElseIf CurrentAssemblyAdapter.Done = False And CurrentAssemblyAdapter.Incomplete = False Then
                 'Если собрание не имеет статуса «Проведено» или «Не состоялось» выводится сообщение
                 ShowEfrsbRequirementNotice(CurrentAssemblyAdapter.Type, AMAState.MainForm)

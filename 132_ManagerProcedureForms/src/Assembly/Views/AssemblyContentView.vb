@@ -110,11 +110,11 @@ Namespace Assembly.Views
                         index = PathHelper.AssemblyIndex
                         ' IIf returns Object, hence the CType. Both branches are enum constants,
                         ' so evaluating both has no side effect.
-                        AssemblyController.AssemblyType = CType(IIf(AMAState.IsBuilderDeptor, AssemblyType.BuildersCreditors, AssemblyType.Creditors), AssemblyType)
+                        AssemblyController.AssemblyType = CType(IIf(AMAState.IsBuilderDeptor, AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType)
 
                     Case "AssemblyCommitteeCreditorSection"
                         index = PathHelper.CommAssemblyIndex
-                        AssemblyController.AssemblyType = AssemblyType.CreditorsCommittee
+                        AssemblyController.AssemblyType = AssemblyType.Committee
 
                     Case "AssemblyWorkerSection"
                         index = PathHelper.AssmblyWorkerIndex
@@ -122,7 +122,7 @@ Namespace Assembly.Views
 
                     Case "AssemblyDevelopers"
                         index = PathHelper.AssemblyDevelopersIndex
-                        AssemblyController.AssemblyType = AssemblyType.Developers
+                        AssemblyController.AssemblyType = AssemblyType.Builders
                 End Select
 
                 ' AssemblyType is set before navigating, so the controller already has the right

@@ -153,16 +153,16 @@ Namespace App.Hashing
                         ' The creditor section picks Объединенное for a builder debtor and
                         ' Общественное otherwise. Both IIf branches are constants, so evaluating
                         ' both has no side effects.
-                        AssemblyController.AssemblyType = CType(IIf(Me.AMAState.IsBuilderDeptor, AssemblyType.Объединенное, AssemblyType.Общественное), AssemblyType)
+                        AssemblyController.AssemblyType = CType(IIf(Me.AMAState.IsBuilderDeptor, AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType)
                     Case "AssemblyCommitteeCreditorSection"
                         pagePath = PathHelper.CommAssemblyIndex
-                        AssemblyController.AssemblyType = AssemblyType.Кредиторский
+                        AssemblyController.AssemblyType = AssemblyType.Committee
                     Case "AssemblyWorkerSection"
                         pagePath = PathHelper.AssmblyWorkerIndex
-                        AssemblyController.AssemblyType = AssemblyType.По_выплатам_работникам
+                        AssemblyController.AssemblyType = AssemblyType.Workers
                     Case "AssemblyDevelopers"
                         pagePath = PathHelper.AssemblyDevelopersIndex
-                        AssemblyController.AssemblyType = AssemblyType.Дольщика
+                        AssemblyController.AssemblyType = AssemblyType.Builders
 
                 End Select
 
