@@ -99,7 +99,7 @@ Public Class DebtorLookupController
         Public Shared SearchAction As OBVEVO.UIBase.Action = _
             New OBVEVO.UIBase.Action(CommandNames.Search, _
                 "", "", _
-                ActionTypes.ToolBar)
+                ActionTypes.DefaultAction)
     End Class
 
 #End Region

@@ -41,7 +41,7 @@ Public Class MailOutController2
         MailOutControllerInstance = Me
         ' The "Ещё" drop-down groups the less frequent actions: forms, inventory printing and
         ' comments.
-        _actionOther = New ActionToolbar("OtherMenu", "Ещё", String.Empty, ActionTypes.TbDropDown, MailActions.MailForms,
+        _actionOther = New ActionToolbar("OtherMenu", "Ещё", String.Empty, ActionTypes.Menu, MailActions.MailForms,
                                          MailActions.PrintInventoryAction, MailActions.AddCommentAction) With {.IsVisibleText = True}
         ' Without a current manager, or a manager with no default address, no envelope option is
         ' shown in bold.
