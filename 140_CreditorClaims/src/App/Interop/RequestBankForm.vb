@@ -304,7 +304,7 @@ Public Class RequestBankForm
                     OBVEVO.Data.LogsController.AddInfoToLogAboutGenerationDocument(AMAState.ManProcId,
                      CreditorClaims.WorkspaceState.CurrentUser?.Id,
                      String.Format("Пакет_запросов_в_банк_для_{0}", CreditorClaims.PathHelper2.ReplaceInvalidFileNameChars(_debtorName, "_"c)),
-                     Path.GetDirectoryName(fileNames.FirstOrDefault), Nothing, OBVEVO.Domain.Logs.ActionType.Created,
+                     Path.GetDirectoryName(fileNames.FirstOrDefault), Nothing, OBVEVO.Domain.Logs.ActionType.CreateRecord,
                      OBVEVO.Domain.Logs.SectionType.Processing,
                      "Document")
                 Catch ex As Exception
