@@ -197,7 +197,7 @@ Namespace CreditorClaims
 					Alert.ShowErrorBox(ex)
 					Return
 				End Try
-				lookupSettings = New LookupSettings("Заполнение первичных данных", New LookupFilter() {LFilters.NewContacts}, TypeLookup.MultipleSelect)
+				lookupSettings = New LookupSettings("Заполнение первичных данных", New LookupFilter() {LFilters.NewContacts}, TypeLookup.Lookup)
 				Dim formLookup As New StandartLookup.FormLookup(lookupSettings)
 				If formLookup.ShowDialog(Me.AMAState.MainForm) = DialogResult.OK Then
 					' The refresh re-enters DoCommand, whose own Finally resets the cursor to the
