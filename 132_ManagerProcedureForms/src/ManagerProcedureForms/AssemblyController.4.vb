@@ -381,7 +381,7 @@ Namespace ManagerProcedureForms
                         ' Btn1 is the first custom button, "Заполнить наименование Росреестра". It
                         ' opens the procedure properties on the tab that holds the Rosreestr
                         ' field.
-                        If result = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Btn1 Then
+                        If result = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Button1 Then
                             Using frm As New ManagerProcedureForm(Me.AMAState.ManProcId, "AdditionalTab", Nothing)
                                 frm.ShowDialog(Me.AMAState.MainForm)
                             End Using

@@ -319,8 +319,8 @@ Namespace ManagerProcedureForms
             ' Returning inside Using still disposes the dialog.
             Using cm = New GARTARO.Data.CS.CustomMessageBox.FormMessageCustomButtons(msg, "Направление в новый раздел торгов", "ОК", GetAssignToCaption(), "", WinAPIWrapper.GetSystemIcon(MessageBoxIcon.Information), 450, False)
                 cm.ShowDialog()
-                If cm.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Result1 Then Return True
-                If cm.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Result2 Then Return False
+                If cm.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Button1 Then Return True
+                If cm.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Button2 Then Return False
                 Return Nothing
             End Using
         End Function

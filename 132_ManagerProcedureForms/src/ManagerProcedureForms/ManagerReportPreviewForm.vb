@@ -1845,7 +1845,7 @@ Namespace ManagerProcedureForms
         Private Sub HandleCommandError(ex As Exception, func As Func(Of String))
         End Sub
 
-        Public Function RunAction(work As Action) As String
+        Public Function RunAction(work As System.Action) As String
             ' An action has no value to return, so it always completes with an empty result.
             Return RunFunc(
                 Function()

@@ -699,11 +699,11 @@ Namespace ManagerProcedureForms
 			raltRequest.Phone = managerInfo.Phone
 			Select Case managerInfo.ManagerRegType
 				Case RaltManagerRequest.RegTypeOne
-					raltRequest.ManagerRegType = RaltManagerRegType.Official
+					raltRequest.ManagerRegType = RaltManagerRegType.ByEfrsb
 				Case RaltManagerRequest.RegTypeTwo
-					raltRequest.ManagerRegType = RaltManagerRegType.UnregisteredCompany
+					raltRequest.ManagerRegType = RaltManagerRegType.TestManager
 				Case RaltManagerRequest.RegTypeThree
-					raltRequest.ManagerRegType = RaltManagerRegType.RegisteredCompany
+					raltRequest.ManagerRegType = RaltManagerRegType.NewManager
 			End Select
 
 			Dim startResult As RaltContractStartResult = _raltApi.ContractStart(raltRequest, Settings.Instance.PRODUCT_VERSION_FULL)
@@ -727,11 +727,11 @@ Namespace ManagerProcedureForms
 			raltRequest.Phone = managerInfo.Phone
 			Select Case managerInfo.ManagerRegType
 				Case RaltManagerRequest.RegTypeOne
-					raltRequest.ManagerRegType = RaltManagerRegType.Official
+					raltRequest.ManagerRegType = RaltManagerRegType.ByEfrsb
 				Case RaltManagerRequest.RegTypeTwo
-					raltRequest.ManagerRegType = RaltManagerRegType.UnregisteredCompany
+					raltRequest.ManagerRegType = RaltManagerRegType.TestManager
 				Case RaltManagerRequest.RegTypeThree
-					raltRequest.ManagerRegType = RaltManagerRegType.RegisteredCompany
+					raltRequest.ManagerRegType = RaltManagerRegType.NewManager
 			End Select
 
 			Return _raltApi.ResendCode(_idTrial, raltRequest)

@@ -676,9 +676,9 @@ Public Class PacketRequestBridge
         Using ofrm As New FormMessageCustomButtons(message, "", firstButtonText, secondButtonText, "", WinAPIWrapper.GetSystemIcon(MessageBoxIcon.Exclamation), 450, False)
             ofrm.ShowDialog(_owner)
             Select Case ofrm.CustomButtonResult
-                Case CustomButtonResult.Cancel
+                Case CustomButtonResult.Button1
                     Return False
-                Case CustomButtonResult.Sign
+                Case CustomButtonResult.Button2
                     Return True
                 Case Else
                     Return False

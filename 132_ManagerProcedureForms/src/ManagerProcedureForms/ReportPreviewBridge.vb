@@ -77,10 +77,10 @@ Public Class ReportPreviewBridge
         ' and "Нет" gives False.
         Using form As New GARTARO.Data.CS.CustomMessageBox.FormMessageCustomButtons(message, String.Empty, "Да", "Нет", "Отмена", System.Drawing.SystemIcons.Question, 350, False)
             form.ShowDialog(owner)
-            If form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Custom3 OrElse form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.None Then
+            If form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Button3 OrElse form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.None Then
                 Return Nothing
             Else
-                Return form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Custom1
+                Return form.CustomButtonResult = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Button1
             End If
         End Using
     End Function

@@ -120,7 +120,7 @@ Partial Public Class AccountTransactionForm
 
       ' Btn1 is the "open dependants data" button. The statistic is sent before the debtor form
       ' opens.
-      If dialogBtns = CustomMessageBox.CustomButtonResult.Btn1 Then
+      If dialogBtns = CustomMessageBox.CustomButtonResult.Button1 Then
          DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId,
                                                       DMStatisticSections.DependentsInfo_ManagerProps_Button, Nothing)
 

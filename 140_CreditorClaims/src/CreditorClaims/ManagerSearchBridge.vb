@@ -699,11 +699,11 @@ Public Class ManagerSearchBridge
 
         Select Case al.ManagerRegType
             Case 1
-                am.ManagerRegType = RaltManagerRegType.fsa
+                am.ManagerRegType = RaltManagerRegType.ByEfrsb
             Case 2
-                am.ManagerRegType = RaltManagerRegType.Арбитражный
+                am.ManagerRegType = RaltManagerRegType.TestManager
             Case 3
-                am.ManagerRegType = RaltManagerRegType.Нет
+                am.ManagerRegType = RaltManagerRegType.NewManager
         End Select
 
         Dim an As RaltContractStartResult = _raltApi.ContractStart(am, Settings.Instance.PRODUCT_VERSION_FULL)
@@ -734,11 +734,11 @@ Public Class ManagerSearchBridge
 
         Select Case al.ManagerRegType
             Case 1
-                am.ManagerRegType = RaltManagerRegType.fsa
+                am.ManagerRegType = RaltManagerRegType.ByEfrsb
             Case 2
-                am.ManagerRegType = RaltManagerRegType.Арбитражный
+                am.ManagerRegType = RaltManagerRegType.TestManager
             Case 3
-                am.ManagerRegType = RaltManagerRegType.Нет
+                am.ManagerRegType = RaltManagerRegType.NewManager
         End Select
 
         Return _raltApi.ResendCode(_trialId, am)
