@@ -166,14 +166,14 @@ Public Class ReportPreviewBridge
 
     Public Function PreparePersonalWithValidation(massReportAction As OBVEVO.Domain.MassReport.MassReportAction, Optional owner As IWin32Window = Nothing) As OBVEVO.Domain.MassReport.GenerationReport Implements GARTARO.MassReport.Interfaces.IReportPreviewBridge.PreparePersonalWithValidation
         Dim settingsForm As New FormValidationReportInfoSetting With {.HideBtnCancelReportSavingProcess = True, .HideRememberChoice = True}
-        Dim action = ValidationReportAction.Generate
+        Dim action = ValidationReportAction.None
         ' Only the first report in ReportList is prepared. The list must hold at least one report,
         ' because CreateGenerationReport reads its fields.
         Dim finReports = massReportAction.ReportList.FirstOrDefault
         Dim newReportGeneration = CreateGenerationReport(finReports)
         _managerProcedure = Linq.Enumerable.FirstOrDefault(Of OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow)(OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(finReports.ManProcId).ManagerProcedure)
         If _managerProcedure Is Nothing Then Return newReportGeneration
-        If action = ValidationReportAction.Skip Then
+        If action = ValidationReportAction.DontSavingReport Then
             ProgressFormShowMessage(String.Format("Пропускаем подготовку данных по процедуре {0}, {1}", finReports.DebtorName, finReports.ProcedureShortName))
             Return Nothing
         End If
@@ -181,7 +181,7 @@ Public Class ReportPreviewBridge
         Dim managerReportData = GARTARO.ReportPreviewPersonal.Report.ManagerReportData.PreparePersonal(finReports.ManProcId, timeProvider.Now)
         PrepareFileData(finReports.ManProcId, managerReportData)
         ProgressFormShowMessage("Закончили подготавливать данные по процедуре.")
-        If action = ValidationReportAction.Generate Then
+        If action = ValidationReportAction.None Then
             'Начинаем проверку сведений
             ProgressFormShowMessage("Проверка данных для отчёта.")
             ' Index 0 is safe here because the check above already returned when no procedure row
@@ -201,10 +201,10 @@ Public Class ReportPreviewBridge
                 End If
                 ' Cancel and Skip both return Nothing, so the caller cannot tell them apart. Only
                 ' Cancel updates the progress message.
-                If validationReportModel.ValidationReportAction = ValidationReportAction.Cancel Then
+                If validationReportModel.ValidationReportAction = ValidationReportAction.CancelReportSavingProcess Then
                     ProgressFormShowMessage("Отмена генерации отчёта.")
                     Return Nothing
-                ElseIf validationReportModel.ValidationReportAction = ValidationReportAction.Skip Then
+                ElseIf validationReportModel.ValidationReportAction = ValidationReportAction.DontSavingReport Then
                     Return Nothing
                 End If
             End If
@@ -441,11 +441,11 @@ Public Class ReportPreviewBridge
         ' statistic.
         Dim controller = TryCast(OBVEVO.UIBase.AMABaseController.Instance, MainController)
         Select Case status
-            Case OBVEVO.Domain.MassReport.ReportStatus.Approve
+            Case OBVEVO.Domain.MassReport.ReportStatus.Approved
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_Утвердить_Один, Nothing)
             Case OBVEVO.Domain.MassReport.ReportStatus.Send
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_ОтправкаКредиторам, Nothing)
-            Case OBVEVO.Domain.MassReport.ReportStatus.Store
+            Case OBVEVO.Domain.MassReport.ReportStatus.Stored
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один, Nothing)
             Case OBVEVO.Domain.MassReport.ReportStatus.Arbitr
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_передан_АУ, Nothing)

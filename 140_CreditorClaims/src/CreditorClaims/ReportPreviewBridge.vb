@@ -178,7 +178,7 @@ Namespace CreditorClaims
             Dim reportGen = ToGenerationReport(report)
             _sectionInfo = ManagerProcedureBO.GetByManProcId(report.ManProcId).ManagerProcedure.FirstOrDefault
             If _sectionInfo IsNot Nothing Then
-                If validationResult = ValidationReportAction.DoNotPrepare Then
+                If validationResult = ValidationReportAction.DontSavingReport Then
                     ProgressFormShowMessage($"Пропускаем подготовку данных по процедуре {report.DebtorName}, {report.ProcedureShortName}")
                     Return Nothing
                 End If
@@ -192,7 +192,7 @@ Namespace CreditorClaims
 
                 ProgressFormShowMessage("Закончили подготавливать данные по процедуре.")
 
-                If (validationResult = ValidationReportAction.ShowValidateForm) Then
+                If (validationResult = ValidationReportAction.None) Then
                     ProgressFormShowMessage("Проверка данных для отчёта.")
                     _sectionInfo = ManagerProcedureBO.GetByManProcId(report.ManProcId).ManagerProcedure(0)
                     Dim reportOptions = ManagerReportSettingHelper.GetManagerReportSettings(_sectionInfo)
@@ -209,10 +209,10 @@ Namespace CreditorClaims
 
                         ' Both abort and skip return Nothing, so callers must handle a missing
                         ' result.
-                        If model.ValidationReportAction = ValidationReportAction.AbortReportSavingProcess Then
+                        If model.ValidationReportAction = ValidationReportAction.CancelReportSavingProcess Then
                             ProgressFormShowMessage("Отмена генерации отчёта.")
                             Return Nothing
-                        ElseIf model.ValidationReportAction = ValidationReportAction.DoNotPrepare Then
+                        ElseIf model.ValidationReportAction = ValidationReportAction.DontSavingReport Then
                             Return Nothing
                         End If
                     End If
