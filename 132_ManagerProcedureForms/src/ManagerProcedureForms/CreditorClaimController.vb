@@ -155,7 +155,7 @@ Public Class CreditorClaimController
     Dim createClaimInfo2 As List(Of ClaimInfo) = CreditorClaimBO.CalculateForDistributeClaim(cd, saldo)
     Dim ad As New AccountDS()
     Dim hd As New CreditorRegistryDS()
-    Dim fm As New ClaimDistributionDialog(createClaimInfo2, saldo, AMAState.IsBuilderDeptor, queue, 0, ad, hd, AMAState.ManProcId)
+    Dim fm As New AmountDistributionForm(createClaimInfo2, saldo, AMAState.IsBuilderDeptor, queue, 0, ad, hd, AMAState.ManProcId)
     If fm.ShowDialog() = Windows.Forms.DialogResult.OK Then
       ' History is created first, transactions saved next, then each history row gets the
       ' outcome_id of its transaction by hist_id. Rows without a matching transaction keep their
@@ -201,13 +201,13 @@ Public Class CreditorClaimController
 
   Public Overrides ReadOnly Property ToolbarActions() As OBVEVO.UIBase.Action()
     Get
-      Return New OBVEVO.UIBase.Action() {ClaimCommands.CreditorProps(TypeDeptor), ClaimCommands.DelClaim, ClaimCommands.ClaimProps, ClaimCommands.MoveClaimToSecondQueue, ClaimCommands.MoveClaimToFirstQueue, ExtraToolbarAction()}
+      Return New OBVEVO.UIBase.Action() {RegistryActions.GetNewClaimMenu(TypeDeptor), RegistryActions.MassRepaymentAction, RegistryActions.PrintRegistryAction, RegistryActions.CloneClaimAction, RegistryActions.DeleteClaimAction, RegistryActions.GetOtherMenu(TypeDeptor)}
     End Get
   End Property
 
   Public Overrides ReadOnly Property PopupActions() As OBVEVO.UIBase.Action()
     Get
-      Return New OBVEVO.UIBase.Action() {ClaimCommands.MoveClaimToOtherQueueMenu, ClaimCommands.MoveClaimToSecondQueue, ClaimCommands.ClaimProps, ClaimCommands.MoveClaimToFirstQueue, ClaimCommands.CreditorProps(PopupTarget()), ClaimCommands.CreditorCard(PopupTarget())
+      Return New OBVEVO.UIBase.Action() {RegistryActions.ClaimPropsAction, RegistryActions.CloneClaimAction, RegistryActions.PrintRegistryAction, RegistryActions.DeleteClaimAction, RegistryActions.GetDistributeMenu(TypeDeptor), RegistryActions.GetMoveWithReasonMenu(TypeDeptor)
                          }
     End Get
   End Property

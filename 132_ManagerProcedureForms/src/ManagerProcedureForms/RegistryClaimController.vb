@@ -372,7 +372,7 @@ Namespace ManagerProcedureForms
             ' Claims with nothing left to pay are not offered for distribution. lTotalRestSum is
             ' filled by the call above.
             Dim claimListToDistribute As List(Of ClaimInfo) = claimsList.Where(Function(claim) claim.RestSum <> 0).ToList()
-            Dim distributeForm As New DistributeClaimsForm(claimListToDistribute, lTotalRestSum, AMAState.IsBuilderDeptor, queue, part, AMAState.ManProcId, resultsSet, ResultsHistory)
+            Dim distributeForm As New DistributionForm(claimListToDistribute, lTotalRestSum, AMAState.IsBuilderDeptor, queue, part, AMAState.ManProcId, resultsSet, ResultsHistory)
 
             If distributeForm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 ' History rows are created before the transactions are saved. Their outcome ids
