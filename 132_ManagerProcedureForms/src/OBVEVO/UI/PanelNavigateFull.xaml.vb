@@ -28,14 +28,14 @@ Partial Public Class PanelNavigateFull
     Public State As PanelNavigateWPFState
 
     Public Sub SetSections(ByVal sections As AMASection())
-        State = New PanelNavigateWPFState(SectionNameHelper.GetSections(Nothing))
+        State = New PanelNavigateWPFState(SectionCatalog.GetSections(Nothing))
         Me.DataContext = State
     End Sub
 
     Public Sub RefreshView(ByVal manproc_id As Guid)
         ' Builds new state for the given procedure and rebinds, replacing the previous state
         ' object.
-        State = New PanelNavigateWPFState(SectionNameHelper.GetSections(manproc_id))
+        State = New PanelNavigateWPFState(SectionCatalog.GetSections(manproc_id))
         Me.DataContext = State
         ' Runs after rebinding, so section updates reach the view that is now bound.
         State.Refresh()

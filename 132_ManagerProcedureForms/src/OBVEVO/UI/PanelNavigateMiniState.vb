@@ -151,7 +151,7 @@ Public Class AMASection
 
     Public ReadOnly Property IsCurrent As Boolean
         Get
-            ' Compares against the current section after it passes through SectionNameHelper.nhp.
+            ' Compares against the current section after it passes through SectionCatalog.GetSectionName.
             Return Command = CurrentSection
         End Get
     End Property
@@ -176,7 +176,7 @@ Public Class AMASection
 
     Private ReadOnly Property CurrentSection As String
         Get
-            Return SectionNameHelper.nhp(AMAState.CurrentSection)
+            Return SectionCatalog.GetSectionName(AMAState.CurrentSection)
         End Get
     End Property
 
@@ -356,7 +356,7 @@ Public Class ActionSimple
     Public ReadOnly Property IsCurrent As Boolean
         Get
             ' Compares against the raw AMAState.CurrentSection. AMASection.IsCurrent compares
-            ' against the value after SectionNameHelper.nhp.
+            ' against the value after SectionCatalog.GetSectionName.
             Return Command = AMAState.CurrentSection
         End Get
     End Property
