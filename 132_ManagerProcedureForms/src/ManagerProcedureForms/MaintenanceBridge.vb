@@ -54,12 +54,12 @@ Public Class MaintenanceBridge
     End Sub
 
     Public Sub StopBackgroundThreads() Implements IMaintenanceBridge.StopBackgroundThreads
-        BackgroundThreadManager.Instance.StopService()
-        BackgroundThreadManager.Instance.StopTimer()
+        CreditorClaims.TaskScheduler.Instance.CancelAll()
+        CreditorClaims.TaskScheduler.Instance.WaitUntilIdle()
     End Sub
 
     Public Sub StartBackgroundThreads() Implements IMaintenanceBridge.StartBackgroundThreads
-        BackgroundThreadManager.Instance.StartService()
+        CreditorClaims.TaskScheduler.Instance.ActivateAll()
     End Sub
 
     Public Sub CloseDbConnection() Implements IMaintenanceBridge.CloseDbConnection

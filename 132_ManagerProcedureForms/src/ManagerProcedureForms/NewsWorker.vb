@@ -41,7 +41,7 @@ Namespace ManagerProcedureForms
 
                         OBVEVO.Data.BO.MessageBO.CheckNews(selectedManagerId, WorkspaceState.ProductEdition, Connection) 'Проверяем новости компании
                         OBVEVO.Data.BO.MessageBO.DeleteOldMessages(WorkspaceState.CurrentUser.Id, Connection) 'Удаляем старые новости
-                        BackgroundThreadManager.Instance.b()
+                        CreditorClaims.TaskScheduler.Instance.ScheduleCheckTasks()
                         Connection.Close()
                     End Using
                 End If

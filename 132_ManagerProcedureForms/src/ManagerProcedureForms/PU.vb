@@ -147,11 +147,11 @@ Namespace ManagerProcedureForms
         Implements IModuleRsemBridge
 
         Public Sub SendExceptionInfo(source As String, message As String, stackTrace As String) Implements IModuleRsemBridge.SendExceptionInfo
-            Dim threadManager As BackgroundThreadManager = BackgroundThreadManager.Instance
+            Dim threadManager As CreditorClaims.TaskScheduler = CreditorClaims.TaskScheduler.Instance
             ' Every report is queued first, and a send starts only when the manager is not busy.
-            threadManager.Add(source, message, stackTrace, "rsem")
+            threadManager.QueueMessage(source, message, stackTrace, "rsem")
             If Not threadManager.IsBusy Then
-                threadManager.Send()
+                threadManager.RemoveFinishedTasks()
             End If
         End Sub
 

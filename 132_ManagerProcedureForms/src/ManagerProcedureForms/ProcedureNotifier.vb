@@ -296,20 +296,20 @@ Public Class ProcedureNotifier
     ''' but carry the module name.
     ''' </summary>
     Private Sub OnModuleInvokeError(ByVal e As ModuleInvokeException)
-        Dim logWs = BackgroundThreadManager.Instance
-        logWs.A(e.ClassName, e.Message, e.StackTrace, e.ModuleName)
+        Dim logWs = CreditorClaims.TaskScheduler.Instance
+        logWs.QueueMessage(e.ClassName, e.Message, e.StackTrace, e.ModuleName)
 
         If Not logWs.IsBusy Then
-            logWs.C()
+            logWs.RemoveFinishedTasks()
         End If
     End Sub
 
     Private Sub FireErrorWebService(ByVal className As String, ByVal message As String, ByVal stackTrace As String)
-        Dim ws = BackgroundThreadManager.Instance
-        ws.A(className, message, stackTrace, Nothing)
+        Dim ws = CreditorClaims.TaskScheduler.Instance
+        ws.QueueMessage(className, message, stackTrace, Nothing)
 
         If Not ws.IsBusy Then
-            ws.C()
+            ws.RemoveFinishedTasks()
         End If
     End Sub
 

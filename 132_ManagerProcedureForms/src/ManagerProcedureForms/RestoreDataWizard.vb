@@ -20,7 +20,7 @@ Public Class RestoreDataWizard
 
         ' The background TaskExistsDB check is paused while the wizard is open. Closed turns it
         ' back on.
-        BackgroundThreadManager.Instance.TaskExistsDB.IsActive = False
+        CreditorClaims.TaskScheduler.Instance.TaskExistsDB.IsActive = False
         'This call is required by the Windows Form Designer.
         InitializeComponent()
         GoogleAnalytics.Instance().SendScreen(Me.Text)
@@ -335,7 +335,7 @@ Public Class RestoreDataWizard
     End Sub
 
     Private Sub FormRestoreDataWizard_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
-        BackgroundThreadManager.Instance.TaskExistsDB.IsActive = True
+        CreditorClaims.TaskScheduler.Instance.TaskExistsDB.IsActive = True
     End Sub
 
     ''' Открываем диалоговое окно в настройками восстановления данных из резервной копии
