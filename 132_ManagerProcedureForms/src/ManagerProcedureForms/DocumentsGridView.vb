@@ -24,7 +24,7 @@ Namespace ManagerProcedureForms
             Get
                 ' The getter always returns the shared controller instance. The setter only
                 ' reaches the base, so it does not change what this property returns.
-                Return ActionNameController.ActionControllerInstance
+                Return ActionController.ActionControllerInstance
             End Get
             Set(ByVal value As IController)
                 MyBase.Controller = value
@@ -170,7 +170,7 @@ Namespace ManagerProcedureForms
             If sender Is Nothing Then
                 Exit Sub
             ElseIf TypeOf sender Is OBVEVO.Data.ViewDocumentsDS.ViewDocumentsRow Then
-                ActionNameController.ActionControllerInstance.ShowDocument(CType(sender, OBVEVO.Data.ViewDocumentsDS.ViewDocumentsRow))
+                ActionController.ActionControllerInstance.EditAction(CType(sender, OBVEVO.Data.ViewDocumentsDS.ViewDocumentsRow))
             End If
         End Sub
 
@@ -182,7 +182,7 @@ Namespace ManagerProcedureForms
                 Exit Sub
             ElseIf TypeOf sender Is OBVEVO.Data.ViewDocumentsDS.ViewDocumentsRow Then
                 ' After the done flag changes, the view reloads through the Refresh command.
-                ActionNameController.ChangeDocDone(CType(sender, OBVEVO.Data.ViewDocumentsDS.ViewDocumentsRow), AMAState.ManProcId)
+                ActionController.ToggleActionDone(CType(sender, OBVEVO.Data.ViewDocumentsDS.ViewDocumentsRow), AMAState.ManProcId)
                 Controller.DoCommand("Refresh")
             End If
         End Sub

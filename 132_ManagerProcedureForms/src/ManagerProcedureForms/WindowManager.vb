@@ -51,17 +51,17 @@ Public Class WindowManager
 
             Case "ActionSection"
                 'Действия
-                ActionNameController.Create(_currentFolder.View)
+                ActionController.CreateInstance(_currentFolder.View)
             Case "ContactSection", "ContactSectionByType", "ContactSectionByProcedure"
                 'Контакты
-                AuditLogger.Create(_currentFolder.View)
+                ContactController.Initialize(_currentFolder.View)
 
             Case "ActionNameSection"
                 'Регламент
-                ActionNameController.Create(_currentFolder.View)
+                ActionController.CreateInstance(_currentFolder.View)
             Case "ActionGroupSection"
                 'Группы действий
-                ActionGroupController.Create(_currentFolder.View)
+                ActionDocumentController.Create(_currentFolder.View)
             Case "RegistrySection", "RegistryClaimSection"
                 'Реестр
                 RegistryClaimController.Create(_currentFolder.View)
@@ -73,22 +73,22 @@ Public Class WindowManager
                 MailCommandPage.Create(_currentFolder.View)
             Case "MailInSection"
                 'Входящие сообщения
-                MailInController.Create(_currentFolder.View)
+                MailInController.Initialize(_currentFolder.View)
             Case "MailOutSection"
                 'Исходящие сообщения
                 Global.Exchange.MailOutController.Create(_currentFolder.View)
             Case "MailRegistrySection"
                 'Реестры документов
-                Global.Assembly.Views.MailRegistryController.Create(_currentFolder.View)
+                Global.Collections.MailRegistryController.CreateInstance(_currentFolder.View)
             Case "MailAgreementSection"
                 'Согласования
-                MailAgreementController.Create(_currentFolder.View)
+                MailAgreementController.Initialize(_currentFolder.View)
             Case "MailOrderSection"
                 'Приказы
-                MailOrderController.Create(_currentFolder.View)
+                MailOrderController.Initialize(_currentFolder.View)
             Case "MailOtherSection"
                 'Другие документы
-                MailOtherController.Create(_currentFolder.View)
+                MailOtherController.Initialize(_currentFolder.View)
             Case "MassaSection"
                 'Массовая рассылка
                 Dim ManagerProcedureListDataTable As OBVEVO.Data.ManagerProcedureDS = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(ProcedureInfo.ManProcId)
@@ -116,15 +116,15 @@ Public Class WindowManager
             Case "MassaAllSectionByList"
                 EstateController.Initialize(_currentFolder.View)
             Case "MassaDeptorsPropertySection"
-                MassaDeptorsPropertyController.Create(_currentFolder.View)
+                DebtorsPropertyController.CreateInstance(_currentFolder.View)
             Case "FASection"
                 'Дело
-                FAController.Create(_currentFolder.View)
+                FinancialAnalysisController.CreateInstance(_currentFolder.View)
             Case "AccountingSection"
                 'Бух. отчетность
-                AccountingController.Create(_currentFolder.View)
+                AccountingController.CreateInstance(_currentFolder.View)
             Case "AccountingSummarySection"
-                AccountingSummaryController.Create(_currentFolder.View)
+                AccountingAllController2.CreateInstance(_currentFolder.View)
             Case "AccountingAllSection"
                 'Бух. отчетность
                 AccountingAllController.Initialize(_currentFolder.View)
@@ -147,7 +147,7 @@ Public Class WindowManager
                 OBVEVO.Auction2Controller.Init(_currentFolder.View)
             Case "CashOperationsSection"
                 ' Денежные операции
-                AccountingController.Create(_currentFolder.View)
+                AccountingController.CreateInstance(_currentFolder.View)
             ' This label is compared literally, including the « » quotes, so the section name must
             ' carry them exactly.
             Case "AssemblyCreditorSection", "«Перейти в раздел электронных собраний кредиторов»"
@@ -164,22 +164,22 @@ Public Class WindowManager
                 AssemblyController.Create(_currentFolder.View)
             Case "Scheduller"
                 'Расписание
-                Global.Approvals.SchedulerController.Create(_currentFolder.View)
+                Global.App.Tuples.SchedullerController.Create(_currentFolder.View)
             Case "RegistryClaimCurSection"
                 'Реестр требований
                 CreditorClaimController.Create(_currentFolder.View)
             Case "RegistryCreditorCurSection"
                 'Реестр кредиторов
-                RegistryCreditorCurController.Create(_currentFolder.View)
+                RegistryCreditorCurController.CreateInstance(_currentFolder.View)
             Case "RegistryClaimBuildingsSection"
                 'Реестр зданий требований
-                RegistryClaimBuildingsController.Create(_currentFolder.View)
+                RegistryClaimsController.CreateInstance(_currentFolder.View)
             Case "RegistryCreditorBuildingsSection"
                 'Реестр зданий кредиторов
-                RegistryCreditorBuildingsController.Create(_currentFolder.View)
+                RegistryCreditorBuildingsController.CreateInstance(_currentFolder.View)
             Case "RegistryObjectBuildingsSection"
                 'Реестр зданий объектов
-                RegistryObjectBuildingsController.Create(_currentFolder.View)
+                BuildingsController.CreateInstance(_currentFolder.View)
 
         End Select
     End Sub
