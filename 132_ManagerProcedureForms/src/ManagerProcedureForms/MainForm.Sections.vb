@@ -116,7 +116,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "ActionNameSection"
         ' Each subsection sets its controller and view before LoadContentView, and records itself
         ' as the action section to reopen.
-        m_Inst = New ActionNameController(View)
+        m_Inst = New ActionController(View)
         AMAState.currentActionSection = "ActionNameSection"
         AMAState.ContentView = New DocumentsGridView()
         LoadContentView()
@@ -124,9 +124,9 @@ Partial Public Class MainController
 
     Public Sub ShowActionGroupSection()
         AMAState.CurrentSection = "ActionGroupSection"
-        m_Inst = New ActionGroupController(View)
+        m_Inst = New ActionDocumentController(View)
         AMAState.currentActionSection = "ActionGroupSection"
-        AMAState.ContentView = New ActionGroupContentView()
+        AMAState.ContentView = New DocumentGroupsView()
         LoadContentView()
     End Sub
 
@@ -273,7 +273,7 @@ Partial Public Class MainController
 
     Public Sub ShowSchedulerSection()
         AMAState.CurrentSection = "Scheduller"
-        m_Inst = New Global.Approvals.SchedulerController(View)
+        m_Inst = New Global.App.Tuples.SchedullerController(View)
         AMAState.ContentView = New Global.BackgroundTasks.SchedulerView()
         LoadContentView()
     End Sub
@@ -331,7 +331,7 @@ Partial Public Class MainController
         m_Inst = New RegistryCreditorCurController(View)
         AMAState.currentRegistryItem = "RegistryCreditorCurSection"
         AMAState.currentCashSection = "RegistryCreditorCurSection"
-        AMAState.ContentView = New RegistryCreditorCurContentView()
+        AMAState.ContentView = New RegistryCreditorCurView()
         LoadContentView()
     End Sub
 
@@ -347,15 +347,15 @@ Partial Public Class MainController
 
     Public Sub ShowRegistryObjectBuildingsSection()
         AMAState.CurrentSection = "RegistryObjectBuildingsSection"
-        m_Inst = New RegistryObjectBuildingsController(View)
+        m_Inst = New BuildingsController(View)
         AMAState.currentRegistryBuildings = "RegistryObjectBuildingsSection"
-        AMAState.ContentView = New RegistryObjectBuildingsContentView()
+        AMAState.ContentView = New RegistryBuildingsGrid()
         LoadContentView()
     End Sub
 
     Public Sub ShowRegistryClaimBuildingsSection()
         AMAState.CurrentSection = "RegistryClaimBuildingsSection"
-        m_Inst = New RegistryClaimBuildingsController(View)
+        m_Inst = New RegistryClaimsController(View)
         AMAState.currentRegistryBuildings = "RegistryClaimBuildingsSection"
         AMAState.ContentView = New RegistryClaimBuildingsContentView()
         LoadContentView()
@@ -365,7 +365,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "RegistryCreditorBuildingsSection"
         m_Inst = New RegistryCreditorBuildingsController(View)
         AMAState.currentRegistryBuildings = "RegistryCreditorBuildingsSection"
-        AMAState.ContentView = New RegistryCreditorBuildingsContentView()
+        AMAState.ContentView = New CreditorBuildingsView()
         LoadContentView()
     End Sub
 
@@ -391,15 +391,15 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailOutSection"
         m_Inst = New Global.Exchange.MailOutController(View)
         AMAState.currentMailSection = "MailOutSection"
-        AMAState.ContentView = New Global.b.MailOutContentView()
+        AMAState.ContentView = New Global.MailViews.MailOutContentView()
         LoadContentView()
     End Sub
 
     Public Sub ShowMailRegistrySection()
         AMAState.CurrentSection = "MailRegistrySection"
-        m_Inst = New Global.Assembly.Views.MailRegistryController(View)
+        m_Inst = New Global.Collections.MailRegistryController(View)
         AMAState.currentMailSection = "MailRegistrySection"
-        AMAState.ContentView = New Global.b.MailRegistryContentView()
+        AMAState.ContentView = New Global.MailViews.MailRegistryContentView()
         LoadContentView()
     End Sub
 
@@ -407,7 +407,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailAgreementSection"
         m_Inst = New MailAgreementController(View)
         AMAState.currentMailSection = "MailAgreementSection"
-        AMAState.ContentView = New Global.b.MailAgreementContentView()
+        AMAState.ContentView = New Global.MailViews.MailAgreementContentView()
         LoadContentView()
     End Sub
 
@@ -415,7 +415,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailOrderSection"
         m_Inst = New MailOrderController(View)
         AMAState.currentMailSection = "MailOrderSection"
-        AMAState.ContentView = New MailOrderContentView()
+        AMAState.ContentView = New MailOrderGrid()
         LoadContentView()
     End Sub
 
@@ -423,7 +423,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailOtherSection"
         m_Inst = New MailOtherController(View)
         AMAState.currentMailSection = "MailOtherSection"
-        AMAState.ContentView = New MailOtherContentView()
+        AMAState.ContentView = New MailOtherGrid()
         LoadContentView()
     End Sub
 
@@ -465,15 +465,15 @@ Partial Public Class MainController
 
     Public Sub ShowMassaDeptorsPropertySection()
         AMAState.CurrentSection = "MassaDeptorsPropertySection"
-        m_Inst = New MassaDeptorsPropertyController(View)
+        m_Inst = New DebtorsPropertyController(View)
         AMAState.currentMassaSection = "MassaDeptorsPropertySection"
-        AMAState.ContentView = New MassaDeptorsPropertyContentView()
+        AMAState.ContentView = New DebtorsPropertyGrid()
         LoadContentView()
     End Sub
 
     Public Sub ShowFASection()
         AMAState.CurrentSection = "FASection"
-        m_Inst = New FAController(View)
+        m_Inst = New FinancialAnalysisController(View)
         AMAState.ContentView = New Global.App.Analytics.Requests.FAContentView()
         LoadContentView()
     End Sub
@@ -511,10 +511,10 @@ Partial Public Class MainController
 
     Public Sub ShowAccountingSummarySection()
         AMAState.CurrentSection = "AccountingSummarySection"
-        m_Inst = New AccountingSummaryController(View)
+        m_Inst = New AccountingAllController2(View)
         AMAState.currentAccountingSection = "AccountingSummarySection"
         AMAState.currentCashSection = "AccountingSummarySection"
-        AMAState.ContentView = New AccountingSummaryContentView()
+        AMAState.ContentView = New AccountSummaryView()
         LoadContentView()
     End Sub
 
