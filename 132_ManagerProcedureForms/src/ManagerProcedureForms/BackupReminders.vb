@@ -9,7 +9,7 @@ Namespace ManagerProcedureForms
 Public Class BackupReminders
 
     Public Shared Sub ShowReminders()
-        Dim oListAppointment As List(Of GARTARO.Domain.Appointment) = OBVEVO.Data.BO.AppointmentBO.GetAppointmentsWithTypes(New GARTARO.Domain.AppointmentType() {GARTARO.Domain.AppointmentType.AddBackup})
+        Dim oListAppointment As List(Of GARTARO.Domain.Appointment) = OBVEVO.Data.BO.AppointmentBO.GetAppointmentsWithTypes(New GARTARO.Domain.AppointmentType() {GARTARO.Domain.AppointmentType.DatabaseBackupRemind})
 
         ' Only the first AddBackup appointment returned is checked. It is moved forward only once
         ' overdue; a future one is left unchanged.
@@ -36,7 +36,7 @@ Public Class BackupReminders
         ' 11:00 on day 15.
         oAppointment.AppointmentDate = DateTime.Now.AddDays(14)
         oAppointment.AppointmentEndDate = oAppointment.AppointmentDate.AddHours(1)
-        oAppointment.Type = GARTARO.Domain.AppointmentType.AddBackup
+        oAppointment.Type = GARTARO.Domain.AppointmentType.DatabaseBackupRemind
         oAppointment.IsUnread = True
         oAppointment.UpdatedDate = DateTime.Now
         oAppointment.Histories = OBVEVO.Data.BO.TaskHistoryHelper.CreateHistoryItem(WorkspaceState.CurrentUser)

@@ -75,7 +75,7 @@ Public Class FinancialReportGenerator
     Public Overloads Sub Start(Optional ByVal includeNotIncluded As Boolean = False)
         mdlIncludeNotIncluded = includeNotIncluded
         Dim td As Threading.Thread = New Threading.Thread(AddressOf LoadReportPage)
-        ProcArgs.State = State.StartLoading
+        ProcArgs.State = State.StartProcess
         ProcArgs.Count = 100
         td.Start()
     End Sub
@@ -819,7 +819,7 @@ Public Class FinancialReportGenerator
 
             If (LicenseState.LicenseState.IsTrial AndAlso isTest) Then
                 OBVEVO.Reports.BO.ComBO.OpenDocumentInPDF(testSaveasExe)
-                ProcArgs.State = State.FinishedLoading
+                ProcArgs.State = State.EndProcess
                 LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
             Else
                 '##############################
@@ -829,7 +829,7 @@ Public Class FinancialReportGenerator
                 msWordApplicationForStartDoc.Visible = False
                 msWordApplicationForStartDoc.Options.ConfirmConversions = False
                 LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
-                ProcArgs.State = State.FinishedLoading
+                ProcArgs.State = State.EndProcess
                 msWordApplicationForStartDoc.Visible = True
                 msWordApplicationForStartDoc.Documents.Open(testSaveasExe)
             End If

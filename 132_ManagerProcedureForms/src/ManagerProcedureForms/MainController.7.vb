@@ -104,7 +104,7 @@ Partial Public Class MainController
                 mainDBImport.StartImport(fileName, typeKM, selectItemAssistantGroup)
 
                 ' The progress form appears only when the import has not already reached Success.
-                If Not mainDBImport.ProcArgs.State = State.Success Then
+                If Not mainDBImport.ProcArgs.State = State.EndProcess Then
                     Dim formProgress = New FormProgress("Импорт данных инвентаризации.", mainDBImport)
                     formProgress.ShowDialog()
                     formProgress.Dispose()

@@ -22,7 +22,7 @@ Namespace ManagerProcedureForms
             ' Other registration states get no reminder, and an existing reminder is left
             ' unchanged.
             If WorkspaceState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.IsSupported Then
-                Dim checkList As List(Of GARTARO.Domain.Appointment) = AppointmentBO.GetAppointmentsWithTypes(New GARTARO.Domain.AppointmentType() {GARTARO.Domain.AppointmentType.SupportEndWaring})
+                Dim checkList As List(Of GARTARO.Domain.Appointment) = AppointmentBO.GetAppointmentsWithTypes(New GARTARO.Domain.AppointmentType() {GARTARO.Domain.AppointmentType.SupportEndBackupRemind})
                 If checkList IsNot Nothing AndAlso checkList.Count > 0 Then
                     ' Only the first reminder found is kept in step. It is rewritten only when the
                     ' end date has moved, so a reminder that was read or done is not reopened on
@@ -44,7 +44,7 @@ Namespace ManagerProcedureForms
             }
             ' The reminder is one hour long.
             appointment.AppointmentEndDate = appointment.AppointmentDate.AddHours(1)
-            appointment.Type = CInt(GARTARO.Domain.AppointmentType.SupportEndWaring)
+            appointment.Type = CInt(GARTARO.Domain.AppointmentType.SupportEndBackupRemind)
             appointment.IsUnread = True
             appointment.UpdatedDate = DateTime.Now
             Dim histories As List(Of GARTARO.Domain.TaskHistory) = TaskHistoryHelper.CreateHistoryItem(WorkspaceState.CurrentUser)

@@ -13,7 +13,7 @@ Namespace CreditorClaims
         ''' ahead, so the reminder recurs; if none exists, one is created.
         ''' </summary>
         Public Shared Sub CheckBackupReminder()
-            Dim appointments As List(Of Appointment) = AppointmentBO.GetAppointmentsWithTypes(New AppointmentType() {AppointmentType.BackupReminder})
+            Dim appointments As List(Of Appointment) = AppointmentBO.GetAppointmentsWithTypes(New AppointmentType() {AppointmentType.DatabaseBackupRemind})
             If appointments IsNot Nothing AndAlso appointments.Count > 0 Then
                 ' The new date counts from the check, not from the old due date. A check 3 days
                 ' after the due date sets the next one 14 days after that check.

@@ -71,7 +71,7 @@ Namespace CreditorClaims
 
             Dim ev As Thread = New Thread(AddressOf RunGeneration)
 
-            ProcArgs.State = Sys.State.Ok
+            ProcArgs.State = Sys.State.StartProcess
             ProcArgs.Count = 100
 
             Call ev.Start()
@@ -771,7 +771,7 @@ Namespace CreditorClaims
 
                 If (Launcher.Host.IsTrial = True AndAlso isTestUser <> False) Then
                     ComBO.OpenDocumentInPDF(destinationPath)
-                    ProcArgs.State = Sys.State.Complit
+                    ProcArgs.State = Sys.State.EndProcess
                     LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, _dificationId, destinationFileName, destinationPath, Guid.Empty, ActionType.GenerateDocument, SectionType.FinancialAnalysis, "Document")
                 Else
                     Dim wordApplication As New Word.ApplicationClass
@@ -779,7 +779,7 @@ Namespace CreditorClaims
                     wordApplication.Options.ConfirmConversions = False
                     LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, _dificationId, destinationFileName, destinationPath, Guid.Empty, ActionType.GenerateDocument, SectionType.FinancialAnalysis, "Document")
 
-                    ProcArgs.State = Sys.State.Complit
+                    ProcArgs.State = Sys.State.EndProcess
                     wordApplication.Visible = True
                     wordApplication.Documents.Open(destinationPath)
                 End If

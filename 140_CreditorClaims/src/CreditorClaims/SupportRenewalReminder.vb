@@ -21,7 +21,7 @@ Public Class SupportRenewalReminder
     Public Shared Sub CheckSupportReminder()
         If WorkspaceState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.IsSupported Then
             Dim appointments = AppointmentBO.GetAppointmentsWithTypes(
-                {GARTARO.Domain.AppointmentType.AppointmentNotificationSupportEndRemind})
+                {GARTARO.Domain.AppointmentType.SupportEndBackupRemind})
             If appointments IsNot Nothing AndAlso appointments.Count > 0 Then
                 ' Rewrites the reminder only when its date differs from the computed one, so
                 ' repeated checks leave it unchanged. The comparison includes the time of day.
@@ -40,7 +40,7 @@ Public Class SupportRenewalReminder
         }
 
         remind.AppointmentEndDate = remind.AppointmentDate.AddHours(1)
-        remind.Type = GARTARO.Domain.AppointmentType.AppointmentNotificationSupportEndRemind
+        remind.Type = GARTARO.Domain.AppointmentType.SupportEndBackupRemind
         remind.IsUnread = True
         remind.UpdatedDate = Date.Now
         remind.Histories = TaskHistoryHelper.CreateHistoryItem(WorkspaceState.CurrentUser)
