@@ -352,8 +352,8 @@ Partial Public Class AccountTransactionForm
             FillAccountComboBox(cmbDebtorAccountTarget, AccountTypeEnum.Undefined, True)
             FillAccountComboBox(cmbDebtorAccountSource, AccountTypeEnum.Undefined, True)
             If Settings.Instance.ASaveLog Then _accountSourceText = "Создана запись "
-            ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountSource, _manProcId, AccountingGroupsEnum.None)
-            ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountTarget, _manProcId, AccountingGroupsEnum.None)
+            ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountSource, _manProcId, AccountingGroupsEnum.NotDefined)
+            ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountTarget, _manProcId, AccountingGroupsEnum.NotDefined)
         Else 'заполнение данных при редактировании или создании нового но на основе существующего 
             If _accountData Is Nothing OrElse Not _accountData.AccountTransaction.Any() Then
 

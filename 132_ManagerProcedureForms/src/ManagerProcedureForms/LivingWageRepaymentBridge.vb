@@ -203,14 +203,14 @@ Public Class LivingWageRepaymentBridge
 		row.transaction_type = 2
 		' Выплаты производятся на получателя средств
 		Select Case livingWageInfo.ReceivingPaymentsInfo.TransferKind
-			Case ReceivingPayments.TransferKindEnum.Recipient
+			Case ReceivingPayments.TransferKindEnum.ThirdPerson
 				Dim cr = DirectCast(livingWageInfo.ReceivingPaymentsInfo, ReceivingPayments.PaymentReceiver)
 				row.payer = cr.Name
 				GoTo case_credit
-			Case ReceivingPayments.TransferKindEnum.Cash
+			Case ReceivingPayments.TransferKindEnum.CashForDebtor
 				row.payer = livingWageInfo.DebtorName
 				GoTo case_credit
-			Case ReceivingPayments.TransferKindEnum.DebtorAccount
+			Case ReceivingPayments.TransferKindEnum.PermissonFund
 				case_credit:
 				' Подтверждение расхода ДС 
 				row.outcome_is_confirmed = livingWageInfo.IsConfirmed

@@ -86,7 +86,7 @@ Namespace CreditorClaims
                     AccountBO.CalculateRestAmount(accountId, Date.MaxValue.Date)
                 ' A bail-security group also shows the case-wide balance of bail-security accounts
                 ' on top of its own remainder.
-                If accountRecord.account_group = AccountingGroupsEnum.BailSecurity Then
+                If accountRecord.account_group = AccountingGroupsEnum.Mortgage Then
                     currentSum +=
                         AccountGroupInfoHelper.GetBalanceSumByType(_manproc_id, AccountTypeEnum.Pledge)
                 End If
@@ -127,7 +127,7 @@ Namespace CreditorClaims
             Dim isDeptorAccountGroup As Boolean = False
             Dim main_flag As Boolean = accountRecord.is_main
             If Not accountRecord.Isaccount_groupNull Then
-                Dim group_flag As Integer = AccountingGroupsEnum.Main
+                Dim group_flag As Integer = AccountingGroupsEnum.DebtorsFounds
                 If accountRecord.account_group = group_flag Then
                     isDeptorAccountGroup = True
                 End If
@@ -164,7 +164,7 @@ Namespace CreditorClaims
             ' Bail-security groups are edited together with the debtor's accounts. The account row
             ' is saved first, then its inreport flag is copied to linked transactions, then the
             ' debtor accounts are saved.
-            If (Not accountRecord.Isaccount_groupNull AndAlso accountRecord.account_group = AccountingGroupsEnum.BailSecurity) Then
+            If (Not accountRecord.Isaccount_groupNull AndAlso accountRecord.account_group = AccountingGroupsEnum.Mortgage) Then
                 Dim manproc_ds As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(accountRecord.manproc_id)
                 Dim manproc_row As ManagerProcedureDS.ManagerProcedureRow = manproc_ds.ManagerProcedure(0)
                 Dim deptor_account_ds As DeptorAccountDS = DeptorAccountBO.GetByDeptorId(manproc_row.deptor_id)
@@ -247,7 +247,7 @@ Namespace CreditorClaims
                         isVerifiedTypeAccountingGroup = True
                     End If
                     If isVerifiedTypeAccountingGroup Then
-                        isMainAccountType = dgvItem.GetRow.account_group = CInt(AccountingGroupsEnum.Main)
+                        isMainAccountType = dgvItem.GetRow.account_group = CInt(AccountingGroupsEnum.DebtorsFounds)
                     End If
                 End If
                 btnDelete.Enabled = Not isVerifiedTypeAccountingGroup

@@ -16,7 +16,7 @@ Partial Public Class AccountTransactionImportForm
     Private Sub FormAccountTransactionImport1C_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Fill AMA / Bank account
         DataUtils.FillAccountCombo(ComboBoxAccountAMA, _dificationId)
-        DataUtils.ExcludeAccountComboItemsByDeptorAccountGroups(ComboBoxAccountAMA, _dificationId, GARTARO.Domain.AccountingGroupsEnum.All)
+        DataUtils.ExcludeAccountComboItemsByDeptorAccountGroups(ComboBoxAccountAMA, _dificationId, GARTARO.Domain.AccountingGroupsEnum.NotDefined)
 
         ' Assumes the procedure id returns at least one row; an empty result fails here.
         Dim managerProcedureRow As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(_dificationId).ManagerProcedure(0)

@@ -236,11 +236,11 @@ Partial Public Class DebtorForm
                     DBCommon.SetDbValue(r, "is_receive_living_wage", _paymentReceiverInfo.IsReceive, DBCommon.DBTypeEnum.Boolean)
                     DBCommon.SetDbValue(r, "transfer_living_wage_kind", CInt(_paymentReceiverInfo.TransferKind), DBCommon.DBTypeEnum.Integer)
                     ' The living wage is marked confirmed for every transfer kind except Credits.
-                    DBCommon.SetDbValue(r, "is_confirmed_living_wage", _paymentReceiverInfo.TransferKind <> TransferKindEnum.Credits, DBCommon.DBTypeEnum.Boolean)
+                    DBCommon.SetDbValue(r, "is_confirmed_living_wage", _paymentReceiverInfo.TransferKind <> TransferKindEnum.PermissonFund, DBCommon.DBTypeEnum.Boolean)
                     DBCommon.SetDbValue(r, "living_wage_account_group", CInt(_paymentReceiverInfo.AccountGroup), DBCommon.DBTypeEnum.Integer)
 
                     ' Создание контакта для перечисления прожиточного минимума
-                    If _paymentReceiverInfo.TransferKind = TransferKindEnum.OtherPerson AndAlso
+                    If _paymentReceiverInfo.TransferKind = TransferKindEnum.ThirdPerson AndAlso
                       Not Guid.TryParse(CType(_paymentReceiverInfo, PaymentReceiver).Id, Nothing) AndAlso
                       Not String.IsNullOrEmpty(CType(_paymentReceiverInfo, PaymentReceiver).Name) Then
 
@@ -273,7 +273,7 @@ Partial Public Class DebtorForm
                     If String.IsNullOrEmpty(CType(_paymentReceiverInfo, PaymentReceiver).Id) Then
                         r.Setliving_wage_contact_idNull()
                     Else
-                        If _paymentReceiverInfo.TransferKind = TransferKindEnum.OtherPerson Then
+                        If _paymentReceiverInfo.TransferKind = TransferKindEnum.ThirdPerson Then
                             DBCommon.SetDbValue(r, "living_wage_contact_id", CType(_paymentReceiverInfo, PaymentReceiver).Id, DBCommon.DBTypeEnum.Guid)
                         End If
                     End If

@@ -248,7 +248,7 @@ Namespace CreditorClaims
                         End If
                     Next
 
-                    Dim accs As AccountDS = AccountBO.GetByGroupAndManprocId(AMAState.ManProcId, AccountingGroupsEnum.Deposit, Nothing)
+                    Dim accs As AccountDS = AccountBO.GetByGroupAndManprocId(AMAState.ManProcId, AccountingGroupsEnum.Makings, Nothing)
                     Dim acc As AccountDS.AccountRow = Nothing
 
                     If accs.Account.Any() Then

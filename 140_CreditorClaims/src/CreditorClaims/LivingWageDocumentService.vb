@@ -147,12 +147,12 @@ Public Class LivingWageDocumentService
         Dim transaction As AccountDS.AccountTransactionRow = AccountTransactionBO.NewAccountTransactionRow(accountDs)
         transaction.transaction_type = TransactionType.Outcome
         Select Case info.ReceivingPaymentsInfo.TransferKind
-            Case TransferKindEnum.PaymentReceiver
+            Case TransferKindEnum.ThirdPerson
                 transaction.payer = CType(info.ReceivingPaymentsInfo, PaymentReceiver).Name
-            Case TransferKindEnum.DebtorName
+            Case TransferKindEnum.CashForDebtor
                 transaction.payer = info.DebtorName
             ' For a transfer to the debtor's account, the payer is left unset.
-            Case TransferKindEnum.DebtorAccount
+            Case TransferKindEnum.PermissonFund
             Case Else
                 Throw New ArgumentException("Необработанное значение")
         End Select
@@ -170,8 +170,8 @@ Public Class LivingWageDocumentService
         End If
         ' A payout from the debtor account group needs the debtor's main account. Without it,
         ' nothing is saved and a message is returned.
-        If info.ReceivingPaymentsInfo.AccountGroup = CInt(AccountingGroupsEnum.Deptor) Then
-            Dim debtorAccount = Enumerable.FirstOrDefault(Of DeptorAccountDS.DeptorAccountRow)(DeptorAccountBO.GetByDeptorIdAndAccountType(debtorId, AccountingGroupsEnum.Deptor).DeptorAccount)
+        If info.ReceivingPaymentsInfo.AccountGroup = CInt(AccountingGroupsEnum.DebtorsFounds) Then
+            Dim debtorAccount = Enumerable.FirstOrDefault(Of DeptorAccountDS.DeptorAccountRow)(DeptorAccountBO.GetByDeptorIdAndAccountType(debtorId, AccountingGroupsEnum.DebtorsFounds).DeptorAccount)
             If debtorAccount IsNot Nothing Then
                 transaction.deptor_account_id = debtorAccount.deptor_account_id
             Else
