@@ -130,7 +130,7 @@ Namespace ManagerProcedureForms
 			Try
 				' DefaultCodePage is a static library setting for the whole process. Entry names
 				' are written and read as 1251 during the run, and Finally puts 866 back.
-				ZipConstants.DefaultCodePage = 1251
+				ZipStrings.CodePage = 1251
 				LastException = Nothing
 				_currentThread = _restoreThread
 				_cancelled = False
@@ -292,7 +292,7 @@ Namespace ManagerProcedureForms
 				' Removes the dump in every outcome. _dumpPath may have been switched to ".bak"
 				' during unpacking.
 				If File.Exists(_dumpPath) Then File.Delete(_dumpPath)
-				ZipConstants.DefaultCodePage = 866
+				ZipStrings.CodePage = 866
 				_restoreThread.Interrupt()
 				_hasError = False
 				' Every error path sets _cancelled, so created files are removed and renamed
@@ -336,7 +336,7 @@ Namespace ManagerProcedureForms
 		''' <remarks></remarks>
 		Private Sub Backup()
 			Try
-				ZipConstants.DefaultCodePage = 1251
+				ZipStrings.CodePage = 1251
 				LastException = Nothing
 				_currentThread = _backupThread
 				_cancelled = False
@@ -419,7 +419,7 @@ Namespace ManagerProcedureForms
 				_cancelled = True
 			Finally
 				If File.Exists(_dumpPath) Then File.Delete(_dumpPath)
-				ZipConstants.DefaultCodePage = 866
+				ZipStrings.CodePage = 866
 				_backupThread.Interrupt()
 				If _cancelled Then _rollbackThread.Start()
 			End Try
@@ -1064,7 +1064,7 @@ Namespace ManagerProcedureForms
 			Dim dumpBakName As String = dumpName + ".bak"
 			Try
 				'Архивы без нашего комментария читаем в кодировке 866
-				If Not IsAmaCodePage(_archivePath) Then ZipConstants.DefaultCodePage = 866
+				If Not IsAmaCodePage(_archivePath) Then ZipStrings.CodePage = 866
 				zipFileGetLength = New ZipInputStream(File.OpenRead(_archivePath))
 				'Пробегаем все файлы в архиве
 				Dim deflateEntry As ZipEntry = zipFileGetLength.GetNextEntry()

@@ -121,7 +121,7 @@ Public Class BackupWorker
         Try
             ' Entry names are read and written with code page 1251 for the length of the job. Both
             ' Finally blocks put back 866.
-            ZipConstants.DefaultCodePage = 1251
+            ZipStrings.CodePage = 1251
 
             _lastException = Nothing
             Me.responsibleThread = Me._restoreThread
@@ -274,7 +274,7 @@ Public Class BackupWorker
             ' The dump in the temp folder is always removed. The rollback thread is a single
             ' Thread object, so one worker can roll back only once.
             If IO.File.Exists(dumpFilePath) Then IO.File.Delete(dumpFilePath)
-            ZipConstants.DefaultCodePage = 866
+            ZipStrings.CodePage = 866
             Me._restoreThread.Interrupt()
             If isCancelProcess Then cancelThread.Start()
         End Try
@@ -314,7 +314,7 @@ Public Class BackupWorker
     ''' </summary>
     Private Sub DoWorkBackup()
         Try
-            ZipConstants.DefaultCodePage = 1251
+            ZipStrings.CodePage = 1251
 
             _lastException = Nothing
             Me.responsibleThread = Me._backupThread
@@ -411,7 +411,7 @@ Public Class BackupWorker
             isCancelProcess = True
         Finally
             If IO.File.Exists(dumpFilePath) Then IO.File.Delete(dumpFilePath)
-            ZipConstants.DefaultCodePage = 866
+            ZipStrings.CodePage = 866
             Me._backupThread.Interrupt()
             If isCancelProcess Then cancelThread.Start()
         End Try
@@ -913,10 +913,10 @@ Public Class BackupWorker
         Dim backupName As String = dumpName + ".backup"
         Dim bakName As String = dumpName + ".bak"
         Try
-            ' ZipConstants.DefaultCodePage is process-wide. The value set here also applies during
+            ' ZipStrings.CodePage is process-wide. The value set here also applies during
             ' RestoreFilesFromArchive, until the Finally block of DoWorkRestore resets it.
             If Not IsWin1251Archive(archiveFilePath) Then
-                ZipConstants.DefaultCodePage = 866
+                ZipStrings.CodePage = 866
             End If
             zipStream = New ZipInputStream(File.OpenRead(archiveFilePath))
             Dim entry As ZipEntry = zipStream.GetNextEntry()
