@@ -33,6 +33,17 @@ namespace OBVEVO.Support {
 			private set { _files = value; }
 		}
 
+		/// <summary>The error being reported, and the module and contract it came from (set by the senders).</summary>
+		public string Exception_ClassName { get; set; }
+
+		public string Exception_Message { get; set; }
+
+		public string Exception_StackTrace { get; set; }
+
+		public string Module { get; set; }
+
+		public string ContractNumber { get; set; }
+
 		public DiagnosticExtraInfo(string User, string Product, string ProductVersion) {
 			// Parameters shadow the property names, so "this." is required here.
 			this.User = User;
