@@ -278,9 +278,9 @@ Namespace ManagerProcedureForms
                     Case "ServiceExportProcedure"
                         Me.ExportProcedureReport()
                     Case "ServiceExportReportXML"
-                        Me.StartBackgroundWork()
+                        Me.ExportProcedureToXmlViaDialog()
                     Case "ServiceExportReportXMLN"
-                        Me.RunExportAsync()
+                        Me.ExportReportToXml()
                     Case "ServiceImportAssets"
                         Me.ImportInventoryFile()
                     Case "ServiceImportCreditorExcel"

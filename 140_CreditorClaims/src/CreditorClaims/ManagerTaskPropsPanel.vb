@@ -326,7 +326,7 @@ Namespace CreditorClaims
                 ' If the main window shows another case, it is switched to this panel's case. The
                 ' outgoing registry opened below then contains the rows just added.
                 If manualMailOutId <> CType(AMABaseController.Instance, MainController).AMAState.ManProcId Then
-                    CType(AMABaseController.Instance, MainController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
+                    CType(AMABaseController.Instance, MainController).SelectManagerProcedure(managerId, deptorId, procedureId)
                 End If
 
                 ' Opening the mail section, then the outgoing subsection, then refreshing brings
@@ -567,7 +567,7 @@ Namespace CreditorClaims
                 Me.Cursor = Cursors.WaitCursor
 
                 If manualMailOutId <> CType(AMABaseController.Instance, MainController).AMAState.ManProcId Then
-                    CType(AMABaseController.Instance, MainController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
+                    CType(AMABaseController.Instance, MainController).SelectManagerProcedure(managerId, deptorId, procedureId)
                 End If
 
                 AMABaseController.Instance.DoCommand("MailSection")
