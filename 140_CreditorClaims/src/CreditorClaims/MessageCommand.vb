@@ -147,7 +147,7 @@ Namespace CreditorClaims
                 Case 1
                     amaController.DoCommand("AnalyticsRequestHistoryWEB")
             End Select
-            amaController.A(rowAQ)
+            amaController.ApplyAnalyticsQuery(rowAQ)
 
         End Sub
 
@@ -357,7 +357,7 @@ Namespace CreditorClaims
                 Exit Sub
             End If
 
-            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).A(
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).SelectManagerProcedure(
                 managerProcedure.manager_id, managerProcedure.deptor_id, managerProcedure.procedure_id)
 
             Dim templateId = Guid.Empty
