@@ -144,7 +144,7 @@ Public Class ContactList
                     Return Nothing
                 End If
             End If
-            Dim Row As DataRow = _row
+            Dim Row As System.Data.DataRow = _row
             Return Row
         End If
         Return Nothing

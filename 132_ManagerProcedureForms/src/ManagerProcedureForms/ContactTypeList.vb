@@ -157,7 +157,7 @@ Public Class ContactTypeList
                 End If
             End If
 
-            Dim Row As DataRow = _row
+            Dim Row As System.Data.DataRow = _row
             Return Row
         End If
         Return Nothing

@@ -113,7 +113,7 @@ Public Class DebtorList
     ''' deletes it and returns Nothing.
     ''' </summary>
     Private Function GetDeptor(contactLite As ContactLite, deptor As DeptorDS, forceEdit As Boolean,
-                               showEditor As Boolean) As DataRow
+                               showEditor As Boolean) As System.Data.DataRow
         Dim contact As ContactFull = ResolveContact(contactLite)
         If Not IsNothing(contact) Then
             Dim row As DeptorDS.DeptorRow = deptor.Deptor.NewDeptorRow()
