@@ -25,7 +25,7 @@ Public Class PrepareBridge
                 ' The procedure type is read from the stored procedure row after the dialog
                 ' closes. ManagerProcedure(0) throws if no row exists for sonDoc, and the Catch
                 ' turns that into a logged error and an empty result.
-                Dim procId As Guid = DBCommon.GetProcedureType(BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0).procedure_id, Nothing)
+                Dim procId As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0).procedure_id, Nothing)
                 Dim procedureTypeLocal As String = DBCommon.GetShortCurrentProcedureName(procId)
                 ' The second argument is the short procedure name (such as "РД" or "РИ"), despite
                 ' the parameter's name, and every Select Case in the debtor mapping branches on
@@ -42,7 +42,7 @@ Public Class PrepareBridge
         Try
             Dim propsForm As New DebtorForm(sonDoc, ManagerProcedureListDataTable)
             If (propsForm.ShowDialog() = DialogResult.OK) Then
-                Dim procId As Guid = DBCommon.GetProcedureType(BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0).procedure_id, Nothing)
+                Dim procId As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0).procedure_id, Nothing)
                 Dim procedureTypeLocal As String = DBCommon.GetShortCurrentProcedureName(procId)
                 Dim data As New DebtorWorkerImport.DebtorRecord(Of Debtor)(GetDataFromInfo(propsForm.DebtorRow, procedureTypeLocal))
                 Return JsonConvert.SerializeObject(data)
