@@ -262,7 +262,7 @@ Public Class MailOutController
         If DBCommon.ProcedureForPhysical(AMAState.ProcedureID) AndAlso Not Settings.Instance.UseOldPacketRequest Then
             Dim bridge As New PacketRequestBridge(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ManProcId, AMAState.ProcedureID, AMAState.MainForm)
             Dim requestForm = CType(GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, bridge, Nothing, False), GARTARO.PacketRequest.Forms.UnionPacketRequestExternal)
-            Using packetRequestForm = New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(requestForm, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.BankOutgoing)
+            Using packetRequestForm = New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(requestForm, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.Bank)
                 bridge.SetOwnerWindow(packetRequestForm)
 
                 If Not packetRequestForm.ShowDialog(AMAState.MainForm) = DialogResult.None Then
@@ -437,9 +437,9 @@ Public Class MailOutController
                     Case FormCustomDialog.CustomDialogResults.Cancel
                         Exit Sub
                     Case FormCustomDialog.CustomDialogResults.Yes
-                        commentStatus = MailOutCommentStatus.ReplaceComment
+                        commentStatus = MailOutCommentStatus.Rewrite
                     Case FormCustomDialog.CustomDialogResults.No
-                        commentStatus = MailOutCommentStatus.CreateComment
+                        commentStatus = MailOutCommentStatus.Append
                 End Select
             End If
 
@@ -450,9 +450,9 @@ Public Class MailOutController
 
                     If (hasRussianPostComment) Then
                         If (Not String.IsNullOrWhiteSpace(row.russian_post_comment)) Then
-                            If (commentStatus = MailOutCommentStatus.ReplaceComment) Then
+                            If (commentStatus = MailOutCommentStatus.Rewrite) Then
                                 UpdateMailOutCommentFromRussianPost(row.mail_id, currentComment)
-                            ElseIf (commentStatus = MailOutCommentStatus.CreateComment) Then
+                            ElseIf (commentStatus = MailOutCommentStatus.Append) Then
                                 Dim addedComment = row.russian_post_comment & vbCrLf & currentComment
                                 UpdateMailOutCommentFromRussianPost(row.mail_id, addedComment)
                             End If

@@ -44,7 +44,7 @@ Public Class ContactList
     End Function
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
-        Return New ContactDialog()
+        Return New ContactEditForm()
     End Function
 
     ''' <summary>
@@ -123,7 +123,7 @@ Public Class ContactList
             _cont.Contact.AddContactRow(_row)
             ContactBO.Create(_cont, Nothing)
 
-            AuditLogger.Add(_cont,
+            ContactController.AddLogsForDataSet(_cont,
                     "Создана запись ",
                     DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId,
                     Nothing)
@@ -133,18 +133,18 @@ Public Class ContactList
                 isIP = forceEdit
             End If
             If showEditor AndAlso isIP = True Then
-                Dim deptorFolder As New ContactDialog(True, _row.contact_id, ManProcId, False, False)
+                Dim deptorFolder As New ContactEditForm(True, _row.contact_id, ManProcId, False, False)
                 If deptorFolder.ShowDialog() <> Windows.Forms.DialogResult.OK Then
                     ' The cancel is logged as a deletion so that it pairs with the creation entry.
                     ContactBO.Delete(_row.contact_id)
-                    AuditLogger.Add(_cont,
+                    ContactController.AddLogsForDataSet(_cont,
                             "Удалена запись ",
                             ManProcId,
                             Nothing)
                     Return Nothing
                 End If
             End If
-            Dim Row As DataRow = _row
+            Dim Row As System.Data.DataRow = _row
             Return Row
         End If
         Return Nothing

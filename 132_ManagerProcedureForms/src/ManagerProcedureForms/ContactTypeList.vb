@@ -65,7 +65,7 @@ Public Class ContactTypeList
     End Function
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
-        Return New ContactDialog(_contactType)
+        Return New ContactEditForm(_contactType)
     End Function
 
     ''' <summary>
@@ -136,7 +136,7 @@ Public Class ContactTypeList
             _cont.Contact.AddContactRow(_row)
             ContactBO.Create(_cont, Nothing)
 
-            AuditLogger.Add(_cont,
+            ContactController.AddLogsForDataSet(_cont,
                     "Создана запись ",
                     DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId,
                     Nothing)
@@ -145,11 +145,11 @@ Public Class ContactTypeList
                 isIP = forceEdit
             End If
             If showEditor AndAlso isIP Then
-                Dim deptorFolder As New ContactDialog(True, _row.contact_id, ManProcId, False, False)
+                Dim deptorFolder As New ContactEditForm(True, _row.contact_id, ManProcId, False, False)
                 If deptorFolder.ShowDialog() <> Windows.Forms.DialogResult.OK Then
                     ' The deletion is audited so that it pairs with the creation entry above.
                     ContactBO.Delete(_row.contact_id)
-                    AuditLogger.Add(_cont,
+                    ContactController.AddLogsForDataSet(_cont,
                             "Удалена запись ",
                             ManProcId,
                             Nothing)
@@ -157,7 +157,7 @@ Public Class ContactTypeList
                 End If
             End If
 
-            Dim Row As DataRow = _row
+            Dim Row As System.Data.DataRow = _row
             Return Row
         End If
         Return Nothing

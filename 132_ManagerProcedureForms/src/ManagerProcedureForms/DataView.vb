@@ -24,7 +24,7 @@ Namespace ManagerProcedureForms
     End Function
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
-      Return New BuildingObjectDialog(Me.ManProcId, Guid.Empty)
+      Return New BuildingPropertiesForm(Me.ManProcId, Guid.Empty)
     End Function
 
   End Class
@@ -118,7 +118,7 @@ Namespace ManagerProcedureForms
     End Sub
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
-      Return New ContactDialog
+      Return New ContactEditForm
     End Function
 
     ''' <summary>
@@ -173,21 +173,21 @@ Namespace ManagerProcedureForms
         ' Contacts created here are always typed OrgDeptor, whatever the analytics record holds.
         OrgDeptor.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company)
         OrgDeptorDs.Contact.AddContactRow(OrgDeptor)
-        ' The contact is saved and journaled before any editor opens, because ContactDialog is
+        ' The contact is saved and journaled before any editor opens, because ContactEditForm is
         ' given the contact_id of an already stored contact. Cancelling that dialog therefore
         ' deletes the stored contact again.
         OBVEVO.Data.BO.ContactBO.Create(OrgDeptorDs)
-        AuditLogger.AddJournal(OrgDeptorDs, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId)
+        ContactController.AddLogsForDataSet(OrgDeptorDs, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId)
         If showEditor = True AndAlso
            editAfterCreate = True Then
-          If (New ContactDialog(
+          If (New ContactEditForm(
             True, OrgDeptor.contact_id, ManProcId, False, False)).ShowDialog = Windows.Forms.DialogResult.OK Then
             Return OrgDeptor
           Else
             ' This is the cancel path. The contact created above is removed, a matching deletion
             ' entry is journaled, and the caller receives Nothing instead of a row.
             OBVEVO.Data.BO.ContactBO.Delete(OrgDeptor.contact_id)
-            AuditLogger.AddJournal(OrgDeptorDs, "Удалена запись ", ManProcId)
+            ContactController.AddLogsForDataSet(OrgDeptorDs, "Удалена запись ", ManProcId)
             Return Nothing
           End If
         Else
@@ -235,7 +235,7 @@ Namespace ManagerProcedureForms
     End Function
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
-      Return New ContactDialog(OBVEVO.Data.DBCommon.ContactType.Bank)
+      Return New ContactEditForm(OBVEVO.Data.DBCommon.ContactType.Bank)
     End Function
 
     ''' <summary>
@@ -296,10 +296,10 @@ Namespace ManagerProcedureForms
           editAfterCreate = True
         End If
         ds.Contact.AddContactRow(Bank)
-        ' As in ContactList2, the bank must exist in the database before ContactDialog is opened
+        ' As in ContactList2, the bank must exist in the database before ContactEditForm is opened
         ' on its contact_id.
         OBVEVO.Data.BO.ContactBO.Create(ds)
-        AuditLogger.AddJournal(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId)
+        ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId)
         ' setAddress is only ever set from editAfterCreate, so at this point it equals
         ' editAfterCreate.
         If editAfterCreate Then
@@ -307,12 +307,12 @@ Namespace ManagerProcedureForms
         End If
         If showEditor = True AndAlso
            setAddress = True Then
-          If (New ContactDialog(
+          If (New ContactEditForm(
             True, Bank.contact_id, ManProcId, False, False)).ShowDialog = Windows.Forms.DialogResult.OK Then
             Return Bank
           Else
             OBVEVO.Data.BO.ContactBO.Delete(Bank.contact_id)
-            AuditLogger.AddJournal(ds, "Удалена запись ", ManProcId)
+            ContactController.AddLogsForDataSet(ds, "Удалена запись ", ManProcId)
             Return Nothing
           End If
         Else
@@ -368,7 +368,7 @@ Namespace ManagerProcedureForms
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
       ' The dialog receives the debtor's accounts as loaded at the moment it is opened.
-      Return New BankAccountDialog(
+      Return New DeptorAccountForm(
         Me.DeptorID,
         OBVEVO.Data.BO.DeptorAccountBO.GetByDeptorId(DeptorID),
         Nothing,

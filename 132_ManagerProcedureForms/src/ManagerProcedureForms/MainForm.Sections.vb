@@ -101,7 +101,7 @@ Partial Public Class MainController
         ' A different root section or the first load marks this as an entry into the section. The
         ' flag is True only while the remembered subsection command below runs, and is cleared
         ' right after it.
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "ActionSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "ActionSection" Or AMAState.IsFirstLoading Then
             AMAState.IsActionSectionEnter = True
         End If
         AMAState.CurrentSection = "ActionSection"
@@ -116,7 +116,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "ActionNameSection"
         ' Each subsection sets its controller and view before LoadContentView, and records itself
         ' as the action section to reopen.
-        m_Inst = New ActionNameController(View)
+        m_Inst = New ActionController(View)
         AMAState.currentActionSection = "ActionNameSection"
         AMAState.ContentView = New DocumentsGridView()
         LoadContentView()
@@ -124,14 +124,14 @@ Partial Public Class MainController
 
     Public Sub ShowActionGroupSection()
         AMAState.CurrentSection = "ActionGroupSection"
-        m_Inst = New ActionGroupController(View)
+        m_Inst = New ActionDocumentController(View)
         AMAState.currentActionSection = "ActionGroupSection"
-        AMAState.ContentView = New ActionGroupContentView()
+        AMAState.ContentView = New DocumentGroupsView()
         LoadContentView()
     End Sub
 
     Public Sub ShowContactSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "ContactSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "ContactSection" Or AMAState.IsFirstLoading Then
             AMAState.IsContactSectionEnter = True
         End If
         AMAState.CurrentSection = "ContactSection"
@@ -157,7 +157,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowAssemblySection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "AssemblySection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "AssemblySection" Or AMAState.IsFirstLoading Then
             AMAState.IsAssemblySectionEnter = True
         End If
         AMAState.CurrentSection = "AssemblySection"
@@ -273,13 +273,13 @@ Partial Public Class MainController
 
     Public Sub ShowSchedulerSection()
         AMAState.CurrentSection = "Scheduller"
-        m_Inst = New Global.Approvals.SchedulerController(View)
+        m_Inst = New Global.App.Tuples.SchedullerController(View)
         AMAState.ContentView = New Global.BackgroundTasks.SchedulerView()
         LoadContentView()
     End Sub
 
     Public Sub ShowRegistrySection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "RegistrySection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "RegistrySection" Or AMAState.IsFirstLoading Then
             AMAState.IsRegistrySectionEnter = True
         End If
         AMAState.CurrentSection = "RegistrySection"
@@ -305,7 +305,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowRegistryCurSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "RegistryCurSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "RegistryCurSection" Or AMAState.IsFirstLoading Then
             AMAState.IsRegistryCurSectionEnter = True
         End If
         AMAState.CurrentSection = "RegistryCurSection"
@@ -331,12 +331,12 @@ Partial Public Class MainController
         m_Inst = New RegistryCreditorCurController(View)
         AMAState.currentRegistryItem = "RegistryCreditorCurSection"
         AMAState.currentCashSection = "RegistryCreditorCurSection"
-        AMAState.ContentView = New RegistryCreditorCurContentView()
+        AMAState.ContentView = New RegistryCreditorCurView()
         LoadContentView()
     End Sub
 
     Public Sub ShowRegistryBuildingsSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "RegistryBuildingsSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "RegistryBuildingsSection" Or AMAState.IsFirstLoading Then
             AMAState.IsRegistryBuildingsSectionEnter = True
         End If
         AMAState.CurrentSection = "RegistryBuildingsSection"
@@ -347,15 +347,15 @@ Partial Public Class MainController
 
     Public Sub ShowRegistryObjectBuildingsSection()
         AMAState.CurrentSection = "RegistryObjectBuildingsSection"
-        m_Inst = New RegistryObjectBuildingsController(View)
+        m_Inst = New BuildingsController(View)
         AMAState.currentRegistryBuildings = "RegistryObjectBuildingsSection"
-        AMAState.ContentView = New RegistryObjectBuildingsContentView()
+        AMAState.ContentView = New RegistryBuildingsGrid()
         LoadContentView()
     End Sub
 
     Public Sub ShowRegistryClaimBuildingsSection()
         AMAState.CurrentSection = "RegistryClaimBuildingsSection"
-        m_Inst = New RegistryClaimBuildingsController(View)
+        m_Inst = New RegistryClaimsController(View)
         AMAState.currentRegistryBuildings = "RegistryClaimBuildingsSection"
         AMAState.ContentView = New RegistryClaimBuildingsContentView()
         LoadContentView()
@@ -365,12 +365,12 @@ Partial Public Class MainController
         AMAState.CurrentSection = "RegistryCreditorBuildingsSection"
         m_Inst = New RegistryCreditorBuildingsController(View)
         AMAState.currentRegistryBuildings = "RegistryCreditorBuildingsSection"
-        AMAState.ContentView = New RegistryCreditorBuildingsContentView()
+        AMAState.ContentView = New CreditorBuildingsView()
         LoadContentView()
     End Sub
 
     Public Sub ShowMailSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "MailSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "MailSection" Or AMAState.IsFirstLoading Then
             AMAState.IsMailSectionEnter = True
         End If
         AMAState.CurrentSection = "MailSection"
@@ -391,15 +391,15 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailOutSection"
         m_Inst = New Global.Exchange.MailOutController(View)
         AMAState.currentMailSection = "MailOutSection"
-        AMAState.ContentView = New Global.b.MailOutContentView()
+        AMAState.ContentView = New Global.MailViews.MailOutContentView()
         LoadContentView()
     End Sub
 
     Public Sub ShowMailRegistrySection()
         AMAState.CurrentSection = "MailRegistrySection"
-        m_Inst = New Global.Assembly.Views.MailRegistryController(View)
+        m_Inst = New Global.Collections.MailRegistryController(View)
         AMAState.currentMailSection = "MailRegistrySection"
-        AMAState.ContentView = New Global.b.MailRegistryContentView()
+        AMAState.ContentView = New Global.MailViews.MailRegistryContentView()
         LoadContentView()
     End Sub
 
@@ -407,7 +407,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailAgreementSection"
         m_Inst = New MailAgreementController(View)
         AMAState.currentMailSection = "MailAgreementSection"
-        AMAState.ContentView = New Global.b.MailAgreementContentView()
+        AMAState.ContentView = New Global.MailViews.MailAgreementContentView()
         LoadContentView()
     End Sub
 
@@ -415,7 +415,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailOrderSection"
         m_Inst = New MailOrderController(View)
         AMAState.currentMailSection = "MailOrderSection"
-        AMAState.ContentView = New MailOrderContentView()
+        AMAState.ContentView = New MailOrderGrid()
         LoadContentView()
     End Sub
 
@@ -423,12 +423,12 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailOtherSection"
         m_Inst = New MailOtherController(View)
         AMAState.currentMailSection = "MailOtherSection"
-        AMAState.ContentView = New MailOtherContentView()
+        AMAState.ContentView = New MailOtherGrid()
         LoadContentView()
     End Sub
 
     Public Sub ShowMassaSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "MassaSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "MassaSection" Or AMAState.IsFirstLoading Then
             AMAState.IsMassaSectionEnter = True
         End If
         AMAState.CurrentSection = "MassaSection"
@@ -465,21 +465,21 @@ Partial Public Class MainController
 
     Public Sub ShowMassaDeptorsPropertySection()
         AMAState.CurrentSection = "MassaDeptorsPropertySection"
-        m_Inst = New MassaDeptorsPropertyController(View)
+        m_Inst = New DebtorsPropertyController(View)
         AMAState.currentMassaSection = "MassaDeptorsPropertySection"
-        AMAState.ContentView = New MassaDeptorsPropertyContentView()
+        AMAState.ContentView = New DebtorsPropertyGrid()
         LoadContentView()
     End Sub
 
     Public Sub ShowFASection()
         AMAState.CurrentSection = "FASection"
-        m_Inst = New FAController(View)
+        m_Inst = New FinancialAnalysisController(View)
         AMAState.ContentView = New Global.App.Analytics.Requests.FAContentView()
         LoadContentView()
     End Sub
 
     Public Sub ShowAccountingSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "AccountingSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "AccountingSection" Or AMAState.IsFirstLoading Then
             AMAState.IsAccountingSectionEnter = True
         End If
         AMAState.CurrentSection = "AccountingSection"
@@ -489,7 +489,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowCashOperationsSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "CashOperationsSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "CashOperationsSection" Or AMAState.IsFirstLoading Then
             AMAState.IsCashOperationsSectionEnter = True
         End If
         AMAState.CurrentSection = "CashOperationsSection"
@@ -511,10 +511,10 @@ Partial Public Class MainController
 
     Public Sub ShowAccountingSummarySection()
         AMAState.CurrentSection = "AccountingSummarySection"
-        m_Inst = New AccountingSummaryController(View)
+        m_Inst = New AccountingAllController2(View)
         AMAState.currentAccountingSection = "AccountingSummarySection"
         AMAState.currentCashSection = "AccountingSummarySection"
-        AMAState.ContentView = New AccountingSummaryContentView()
+        AMAState.ContentView = New AccountSummaryView()
         LoadContentView()
     End Sub
 
@@ -537,7 +537,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowAnalyticsSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "AnalyticsSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "AnalyticsSection" Or AMAState.IsFirstLoading Then
             AMAState.IsAnalyticsSectionEnter = True
         End If
 

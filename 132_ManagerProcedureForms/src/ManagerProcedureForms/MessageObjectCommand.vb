@@ -128,14 +128,14 @@ Namespace ManagerProcedureForms
         Private Sub ShowContact(contactId As Guid)
             If OBVEVO.Data.BO.ContactBO.GetById(contactId, Nothing, Nothing).Contact.Count = 0 Then Return
 
-            Dim contactForm As New ContactDialog(contactId)
+            Dim contactForm As New ContactEditForm(contactId)
             contactForm.ShowDialog(_mainForm)
         End Sub
 
         Private Sub ShowManager(managerId As Guid)
             If OBVEVO.Data.BO.ManagerBO.GetById(managerId).Manager.Count = 0 Then Return
 
-            Dim managerForm As New ManagerPropertiesForm(managerId, False)
+            Dim managerForm As New FormManagerProps(managerId, False)
             managerForm.ShowDialog(_mainForm)
         End Sub
 
@@ -321,7 +321,7 @@ Namespace ManagerProcedureForms
 
             Dim accountRow As OBVEVO.Data.AccountDS.AccountRow = accountDs.Account.Item(0)
 
-            Dim accountForm As New AccountCreationDialog(accountId, accountRow.manproc_id)
+            Dim accountForm As New AccountGroupForm2(accountId, accountRow.manproc_id)
             accountForm.ShowDialog(_mainForm)
         End Sub
 

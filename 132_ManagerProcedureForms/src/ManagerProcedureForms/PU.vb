@@ -71,7 +71,7 @@ Namespace ManagerProcedureForms
 
         Public Sub OpenCourtDocumentForm(manProcId As Guid, courtDocumentId As Guid) Implements IModuleRosaBridge.OpenCourtDocumentForm
             ' Shown without an owner; the dialog result is not checked.
-            Using fm As New ProcedureSettingsForm(manProcId, courtDocumentId)
+            Using fm As New CourtDocumentsForm(manProcId, courtDocumentId)
                 fm.ShowDialog()
             End Using
 
@@ -90,14 +90,14 @@ Namespace ManagerProcedureForms
         ''' EditProcedure follow the same rule.
         ''' </summary>
         Public Function EditManager(managerId As Guid) As ManagerDS.ManagerRow Implements IModuleRosaBridge.EditManager
-            Using ef = New ManagerPropertiesForm(managerId, False)
+            Using ef = New FormManagerProps(managerId, False)
                 If ef.ShowDialog(CurrOwner) = DialogResult.OK Then Return ef.ManagerPropsRow
             End Using
             Return Nothing
         End Function
 
         Public Function EditDeptor(debtorId As Guid, Optional manageInn As String = Nothing) As DeptorDS.DeptorRow Implements IModuleRosaBridge.EditDeptor
-            Using ef = New DebtorEditorDialog(debtorId, manageInn)
+            Using ef = New DebtorForm(debtorId, manageInn)
                 If ef.ShowDialog(CurrOwner) = DialogResult.OK Then Return ef.DebtorRow
             End Using
             Return Nothing
@@ -147,11 +147,11 @@ Namespace ManagerProcedureForms
         Implements IModuleRsemBridge
 
         Public Sub SendExceptionInfo(source As String, message As String, stackTrace As String) Implements IModuleRsemBridge.SendExceptionInfo
-            Dim threadManager As BackgroundThreadManager = BackgroundThreadManager.Instance
+            Dim threadManager As CreditorClaims.TaskScheduler = CreditorClaims.TaskScheduler.Instance
             ' Every report is queued first, and a send starts only when the manager is not busy.
-            threadManager.Add(source, message, stackTrace, "rsem")
+            threadManager.QueueMessage(source, message, stackTrace, "rsem")
             If Not threadManager.IsBusy Then
-                threadManager.Send()
+                threadManager.RemoveFinishedTasks()
             End If
         End Sub
 

@@ -147,12 +147,12 @@ Public Class LivingWageDocumentService
         Dim transaction As AccountDS.AccountTransactionRow = AccountTransactionBO.NewAccountTransactionRow(accountDs)
         transaction.transaction_type = TransactionType.Outcome
         Select Case info.ReceivingPaymentsInfo.TransferKind
-            Case TransferKindEnum.PaymentReceiver
+            Case TransferKindEnum.ThirdPerson
                 transaction.payer = CType(info.ReceivingPaymentsInfo, PaymentReceiver).Name
-            Case TransferKindEnum.DebtorName
+            Case TransferKindEnum.CashForDebtor
                 transaction.payer = info.DebtorName
             ' For a transfer to the debtor's account, the payer is left unset.
-            Case TransferKindEnum.DebtorAccount
+            Case TransferKindEnum.PermissonFund
             Case Else
                 Throw New ArgumentException("Необработанное значение")
         End Select

@@ -169,7 +169,7 @@ Partial Public Class UCProcedureSelector
 
                 Select Case postRegisterForm.PendingAction
                     Case "ShowDebtorProperty"
-                        Dim f3 = New DebtorEditorDialog(selectedProcedure.ManagerProcedure(0).manproc_id)
+                        Dim f3 = New DebtorForm(selectedProcedure.ManagerProcedure(0).manproc_id)
                         f3.ShowDialog()
                     Case "ShowPacketGenerate"
                         Dim currentViewForm As Form = Nothing
@@ -190,7 +190,7 @@ Partial Public Class UCProcedureSelector
                                                                               currentViewForm)
                             Dim packetRequestExternal As UnionPacketRequestExternal = PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, packetRequestBridge, Nothing, False)
 
-                            Using form = New UnionPacketRequestForm(packetRequestExternal, PathHelper.FormsPath, PacketRequestKind.New)
+                            Using form = New UnionPacketRequestForm(packetRequestExternal, PathHelper.FormsPath, PacketRequestKind.KO)
                                 ' ShowDialog blocks until the form closes, so the owner has to be
                                 ' handed to the bridge before it.
                                 packetRequestBridge.SetOwnerWindow(form)
