@@ -242,7 +242,7 @@ Public Class RegistryImporter
             ds.Contact.AddContactRow(rowContact)
             ContactBO.Create(ds, Nothing)
 
-            AuditLogger.AddActionLog(ds, "Создана запись ", _manProcId, Nothing)
+            ContactController.AddLogsForDataSet(ds, "Создана запись ", _manProcId, Nothing)
         Catch ex As Exception
             Throw New Exception("Ошибка при создании записи о контрагенте", ex)
         End Try

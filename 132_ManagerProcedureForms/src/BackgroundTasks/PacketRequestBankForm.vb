@@ -110,7 +110,7 @@ Namespace BackgroundTasks
             MinimumSize = New Size(1200, 630)
             ClientSize = New Size(1320, 800)
             ' Small screens get a client height equal to the minimum height.
-            If LicenseInfo2.IsSmallScreen Then
+            If Launcher.IsSmallScreen Then
                 ClientSize = New Size(1260, 630)
             End If
             MinimizeBox = False
@@ -865,7 +865,7 @@ Namespace BackgroundTasks
         End Sub
 
         Public Function GetIsTrial() As Boolean Implements IExternalPacketRequestBank.GetIsTrial
-            Return LicenseInfo2.Current.IsTrial
+            Return Launcher.CurrentLicense.IsTrial
         End Function
 
         Public Sub AlertInfo(ByVal message As String) Implements IExternalPacketRequestBank.AlertInfo

@@ -300,7 +300,7 @@ Partial Public Class AccountTransactionForm
         If contacts.Contact.Count = 0 Then
             Dim contactId As Guid = ContactBO.CreateContactOnDeptor(deptorRow, Nothing)
             Dim newRow As ContactDS.ContactRow = ContactBO.GetById(contactId, Nothing, Nothing).Contact(0)
-            AuditLogger.Log(ContactBO.GetById(contactId, Nothing, Nothing), "Создана запись ", _manProcId, Nothing)
+            ContactController.AddLogsForDataSet(ContactBO.GetById(contactId, Nothing, Nothing), "Создана запись ", _manProcId, Nothing)
             DeptorContactsBO.Insert(procRow.deptor_id, contactId, Nothing)
             result = newRow
         Else
@@ -342,7 +342,7 @@ Partial Public Class AccountTransactionForm
                 contacts.Contact.AddContactRow(row)
                 Try
                     ContactBO.Create(contacts, Nothing)
-                    AuditLogger.Log(contacts, "Создана запись ", _manProcId, Nothing)
+                    ContactController.AddLogsForDataSet(contacts, "Создана запись ", _manProcId, Nothing)
                     Return row
                 Catch ex As Exception
                     _log.Error(String.Format("Произошла ошибка при сохранении контрагента в базу данных с формы свойств денежной операции. (ИНН контрагента '{0}', ОГРН контрагента '{1}', Наименование контрагента '{2}').", found?.inn, found?.ogrn, found?.title), ex)
@@ -382,7 +382,7 @@ Partial Public Class AccountTransactionForm
             contacts.Contact.AddContactRow(row)
             Try
                 ContactBO.Create(contacts, Nothing)
-                AuditLogger.Log(contacts, "Создана запись ", _manProcId, Nothing)
+                ContactController.AddLogsForDataSet(contacts, "Создана запись ", _manProcId, Nothing)
             Catch ex As Exception
                 Return False
             End Try

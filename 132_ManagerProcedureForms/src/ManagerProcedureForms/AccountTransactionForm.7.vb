@@ -42,7 +42,7 @@ Partial Public Class AccountTransactionForm
         tmpRowContact =
           ContactBO.GetById(ContactBO.CreateContactOnBasisManager(manager, tmpTransaction), tmpTransaction).Contact(0)
 
-        AuditLogger.Audit(tmpRowContact, "", Me._manProcId, Me._dbTransaction)
+        ContactController.AddLogsForRow(tmpRowContact, "", Me._manProcId, Me._dbTransaction)
       Else
         tmpRowContact = tmpContactTable(0)
       End If
@@ -144,7 +144,7 @@ Partial Public Class AccountTransactionForm
         managerContactDs = ContactBO.GetById(ManagerBO.CreateContactForManager(ManagerBO.GetById(WorkspaceState.CurrentManagerId, Me._dbTransaction).Manager(0), Me._dbTransaction), Me._dbTransaction, Nothing)
 
         _contactId = managerContactDs.Contact(0).contact_id
-        AuditLogger.Audit(managerContactDs, "", Me._manProcId, Me._dbTransaction)
+        ContactController.AddLogsForDataSet(managerContactDs, "", Me._manProcId, Me._dbTransaction)
       End If
 
       If String.IsNullOrEmpty(strPaymentBasis) Then
@@ -202,7 +202,7 @@ Partial Public Class AccountTransactionForm
                                                        newCreditorClaimRow.is_mortgaged_property, Me.GetSelectionList,
                                                        _dbTransaction)
 
-    If Settings.Instance.ASaveLog AndAlso LicenseState.LicenseState.Mode = 0 _
+    If Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 _
       Then
       Me.LogClaimChanges(newCreditorClaimRow.claim_id, True)
     End If

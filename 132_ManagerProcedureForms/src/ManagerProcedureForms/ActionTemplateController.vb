@@ -320,7 +320,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Private Function BuildProcedureMenu() As ContextMenu
             Dim result As New ContextMenu()
-            For Each item As ProcedureItem2 In Me.AMAState.ProcedureItems
+            For Each item As ProcedureItem2 In Me.AMAState.ActivityItems
                 Dim cmi As New MenuDialogHelpers.TaggedMenuItem(item.ToString()) With {.Tag = item}
                 AddHandler cmi.Click, AddressOf ProcedureMenuItem_Click
 
@@ -379,11 +379,11 @@ Namespace ManagerProcedureForms
         ''' that the chooser lacks.
         ''' </summary>
         Private Sub FillProcedureList()
-            Me.AMAState.ProcedureItems.Clear()
+            Me.AMAState.ActivityItems.Clear()
 
             Dim procedures As ProcedureDS = ProcedureBO.GetAllExceptOld()
             For Each er As ProcedureDS.ProcedureRow In procedures.Procedure.Rows
-                Me.AMAState.ProcedureItems.Add(New ProcedureItem2(er.readablename, er.procedure_id))
+                Me.AMAState.ActivityItems.Add(New ProcedureItem2(er.readablename, er.procedure_id))
             Next
 
             If DirectCast(Me.AMAState, TemplateFormState).CurrentActivityItem Is Nothing Then

@@ -155,7 +155,7 @@ Public Class AdminForm
         ' licence dialog opens only for a prepared database when both return False. If managers
         ' still cannot be refreshed after the dialog, the form closes and the remaining checks are
         ' skipped.
-        If WorkspaceState.GetStatusAma(True) = StatusDB.Ok AndAlso (Not LicenseManager2.RefreshAllManagers() And Not LicenseManager2.IsLicenseValid()) Then
+        If WorkspaceState.GetStatusDB(True) = StatusDB.Ok AndAlso (Not LicenseManager2.RefreshAllManagers() And Not LicenseManager2.IsLicenseValid()) Then
             Dim frm As New LicenceManagerForm
             frm.ShowDialog()
             If Not LicenseManager2.RefreshAllManagers() Then
@@ -178,7 +178,7 @@ Public Class AdminForm
 
         ' The maintenance-date check runs only for a prepared PocketAccess database with a full
         ' licence, not a replica base, and the check not disabled in settings.
-        If WorkspaceState.GetStatusAma(True) = StatusDB.Ok AndAlso GConnectionType = DBConnectionType.MSAccess Then
+        If WorkspaceState.GetStatusDB(True) = StatusDB.Ok AndAlso GConnectionType = DBConnectionType.MSAccess Then
             If validActual AndAlso Not isMaintDataSynchronized AndAlso Not Settings.Instance.IgnoreMaintenanceCheck Then
                 _controler.RecalculateMaintenanceDate()
                 _controler.ShowMaintenanceFormByMaintenanceDate()
@@ -191,7 +191,7 @@ Public Class AdminForm
 
     Private Function HasValidLicense() As Boolean
         ' A missing licence state counts as invalid; trial, expired or lapsed support also fail.
-        Return LicenseState.LicenseState IsNot Nothing AndAlso Not LicenseState.LicenseState.IsSupportExpired AndAlso Not LicenseState.LicenseState.IsTrial AndAlso Not LicenseState.LicenseState.IsExpired
+        Return Launcher.CurrentLicense IsNot Nothing AndAlso Not Launcher.CurrentLicense.IsSupportExpired AndAlso Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsExpired
     End Function
 
     Private _adminViewModel As AdminPanelViewModel
@@ -201,9 +201,9 @@ Public Class AdminForm
         ' The first failing step stops the rest and is shown as an error box; later views keep
         ' their previous values.
         Try
-            WorkspaceState.has_idManager()
+            WorkspaceState.LoadStatusDB()
 
-            WorkspaceState.get_IDManager_by_efrsbnumber()
+            WorkspaceState.InitializeLicense()
 
             'Вызов затратных по времени операций
             RefreshDbView()
@@ -242,7 +242,7 @@ Public Class AdminForm
 
     Private Sub RefreshDbAdviceView()
 
-        Dim Status As StatusDB = WorkspaceState.GetStatusAma(True)
+        Dim Status As StatusDB = WorkspaceState.GetStatusDB(True)
 
         _adminViewModel.DbInfo.DbType = Settings.Instance.DBConnectionType
         _adminViewModel.Statuses.StatusDB = Status
@@ -259,7 +259,7 @@ Public Class AdminForm
         ' The backup date is read only when the status is none of NotExist, WrongCredentials,
         ' ConnectionError or NoAccess, and it is parsed with ru-RU rules; otherwise the text set above
         ' stays.
-        If WorkspaceState.GetStatusAma(True) <> StatusDB.NotExist AndAlso WorkspaceState.GetStatusAma(True) <> StatusDB.WrongCredentials AndAlso WorkspaceState.GetStatusAma(True) <> StatusDB.ConnectionError AndAlso WorkspaceState.GetStatusAma(True) <> StatusDB.NoAccess AndAlso Date.TryParse(OBVEVO.Data.BO.SystemBO.GetSystemTableValue("DATEBACKUP", Nothing), Globalization.CultureInfo.CreateSpecificCulture("ru-RU"), Globalization.DateTimeStyles.None, Date_backup) Then
+        If WorkspaceState.GetStatusDB(True) <> StatusDB.NotExist AndAlso WorkspaceState.GetStatusDB(True) <> StatusDB.WrongCredentials AndAlso WorkspaceState.GetStatusDB(True) <> StatusDB.ConnectionError AndAlso WorkspaceState.GetStatusDB(True) <> StatusDB.NoAccess AndAlso Date.TryParse(OBVEVO.Data.BO.SystemBO.GetSystemTableValue("DATEBACKUP", Nothing), Globalization.CultureInfo.CreateSpecificCulture("ru-RU"), Globalization.DateTimeStyles.None, Date_backup) Then
             _adminViewModel.DbInfo.BackUpPath = Util.GetDateTime(Date_backup)
         End If
 

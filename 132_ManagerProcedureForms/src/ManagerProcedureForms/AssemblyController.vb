@@ -280,7 +280,7 @@ Partial Public Class AssemblyController
                 _log.WarnFormat("AssemblyController внутри UpdateMemberInfo - начали обновлять данные контрагента")
                 ' The history entry is written after the update and records the updated dataset.
                 ContactBO.Update(contactData, contactRow, Guid.Empty, Nothing)
-                AuditLogger.AddToHistoryTable(contactData, "Изменена запись ", AMAState.ManProcId, Nothing)
+                ContactController.AddLogsForDataSet(contactData, "Изменена запись ", AMAState.ManProcId, Nothing)
                 _log.WarnFormat("AssemblyController внутри UpdateMemberInfo - закончили обновлять данные контрагента")
             End If
         End If

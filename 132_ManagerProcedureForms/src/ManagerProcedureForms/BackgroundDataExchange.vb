@@ -162,11 +162,11 @@ Namespace ManagerProcedureForms
         Public Function IsBackgroundAllowed() As Boolean
             ' Without a current license, background exchange is never allowed. Otherwise it
             ' requires unexpired support, a non-trial license and a database that is not local.
-            If LicenseInfo2.Current Is Nothing Then
+            If Launcher.CurrentLicense Is Nothing Then
                 Return False
             End If
 
-            Return (Not LicenseInfo2.Current.IsSupportExpired) AndAlso (Not LicenseInfo2.Current.IsTrial) AndAlso (Not OBVEVO.Common.Settings.Instance.IsLocalDB)
+            Return (Not Launcher.CurrentLicense.IsSupportExpired) AndAlso (Not Launcher.CurrentLicense.IsTrial) AndAlso (Not OBVEVO.Common.Settings.Instance.IsLocalDB)
         End Function
 
         Private Sub CalculateFullExchangeDate()
@@ -356,7 +356,7 @@ Namespace ManagerProcedureForms
                 .ProductEdition = WorkspaceState.ProductEdition
                 .ContentSyncPath = activeSettings.ContentSyncPath
                 .SendKmForBidding = activeSettings.SendKmForBidding
-                .IsSendDebtorsDebt = Not LicenseInfo2.Current.IsTrial AndAlso Not LicenseInfo2.Current.IsSupportExpired AndAlso HasClientSupport()
+                .IsSendDebtorsDebt = Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired AndAlso HasClientSupport()
                 .LoadControlPersons = activeSettings.LoadControlPersons AndAlso HasClientSupport()
                 .BackgroundTasksSettings = activeSettings.BackgroundTasksSettings
             End With

@@ -123,7 +123,7 @@ Public Class ContactList
             _cont.Contact.AddContactRow(_row)
             ContactBO.Create(_cont, Nothing)
 
-            AuditLogger.Add(_cont,
+            ContactController.AddLogsForDataSet(_cont,
                     "Создана запись ",
                     DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId,
                     Nothing)
@@ -137,7 +137,7 @@ Public Class ContactList
                 If deptorFolder.ShowDialog() <> Windows.Forms.DialogResult.OK Then
                     ' The cancel is logged as a deletion so that it pairs with the creation entry.
                     ContactBO.Delete(_row.contact_id)
-                    AuditLogger.Add(_cont,
+                    ContactController.AddLogsForDataSet(_cont,
                             "Удалена запись ",
                             ManProcId,
                             Nothing)

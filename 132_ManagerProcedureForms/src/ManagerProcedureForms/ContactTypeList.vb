@@ -136,7 +136,7 @@ Public Class ContactTypeList
             _cont.Contact.AddContactRow(_row)
             ContactBO.Create(_cont, Nothing)
 
-            AuditLogger.Add(_cont,
+            ContactController.AddLogsForDataSet(_cont,
                     "Создана запись ",
                     DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId,
                     Nothing)
@@ -149,7 +149,7 @@ Public Class ContactTypeList
                 If deptorFolder.ShowDialog() <> Windows.Forms.DialogResult.OK Then
                     ' The deletion is audited so that it pairs with the creation entry above.
                     ContactBO.Delete(_row.contact_id)
-                    AuditLogger.Add(_cont,
+                    ContactController.AddLogsForDataSet(_cont,
                             "Удалена запись ",
                             ManProcId,
                             Nothing)

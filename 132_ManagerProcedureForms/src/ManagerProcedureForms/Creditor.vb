@@ -289,7 +289,7 @@ Namespace ManagerProcedureForms
 
                 ' The creation entry takes the procedure id from the main controller's state,
                 ' while the deletion entry below uses this lookup's ManProcId.
-                AuditLogger.A(ds, "Создана запись ", DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
+                ContactController.AddLogsForDataSet(ds, "Создана запись ", DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
 
                 'Вопросы могут возникнуть, но делаем общий для всех кодеке =)
                 If reditorClaim Then
@@ -308,7 +308,7 @@ Namespace ManagerProcedureForms
                     If formClSF.ShowDialog <> DialogResult.OK Then
                         OBVEVO.Data.BO.ContactBO.Delete(dr.contact_id)
 
-                        AuditLogger.A(ds, "Удалена запись ", ManProcId, Nothing)
+                        ContactController.AddLogsForDataSet(ds, "Удалена запись ", ManProcId, Nothing)
 
                         dr = Nothing
                     End If
@@ -441,7 +441,7 @@ Namespace ManagerProcedureForms
                 ' a cancelled dialog deletes it again.
                 OBVEVO.Data.BO.ContactBO.Create(ds, Nothing)
 
-                AuditLogger.A(ds, "Создана запись ", DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
+                ContactController.AddLogsForDataSet(ds, "Создана запись ", DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
                 'Вопросы могут возникнуть, но делаем общий для всех кодеке =)
                 If reditorClaim Then
                     bLockSpouseFolder = reditorClaim
@@ -456,7 +456,7 @@ Namespace ManagerProcedureForms
                     If formClSF.ShowDialog <> DialogResult.OK Then
                         OBVEVO.Data.BO.ContactBO.Delete(dr.contact_id)
 
-                        AuditLogger.A(ds, "Удалена запись ", ManProcId, Nothing)
+                        ContactController.AddLogsForDataSet(ds, "Удалена запись ", ManProcId, Nothing)
                         dr = Nothing
 
 

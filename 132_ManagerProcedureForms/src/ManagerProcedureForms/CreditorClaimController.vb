@@ -393,7 +393,7 @@ Public Class CreditorClaimController
 
   Private Function IsNeedAddLogs() As Boolean
     ' Logging needs both the save-log setting and the risk flag of the license.
-    If Settings.Instance.ASaveLog AndAlso LicenseState.LicenseState.FKeyRisk = ActionLog.EKeyRisk.Yes Then
+    If Settings.Instance.ASaveLog AndAlso Launcher.AppType = AppTypeEnum.atLocal Then
       Return True
     Else
       Return False

@@ -794,7 +794,7 @@ Namespace ManagerProcedureForms
             ' %QUERY is left as literal text for the consumer of these settings to replace with
             ' the search string.
             Dim SearchUrl As String = String.Format("{0}/rest/company?auth_token={1}&query=%QUERY&limit=20&offset=0&ver={2}&options[category]=&options[region]=&options[city]=&options[street]=&options[ogrn]=&options[inn]=&options[okpo]=&options[bik]=&options[kpp]=&options[court]=", ALinkAnalytics, token, ver)
-            Dim SupportActive As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now OrElse LicenseInfo2.LicenseState.IsTrial
+            Dim SupportActive As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now OrElse Launcher.CurrentLicense.IsTrial
             Return New SearchSettings With {
                 .SearchAvailable = flag,
                 .Token = token,

@@ -129,17 +129,17 @@ Namespace ManagerProcedureForms
 #Region "Support"
 
         Public Function GetSupportIsActive() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.GetSupportIsActive
-            WorkspaceState.CheckSupportDate()
+            WorkspaceState.InitializeLicense()
             Return WorkspaceState.MaxSupportDate.Date >= DateTime.Now.Date
         End Function
 
         Public Function GetIsTrial() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.GetIsTrial
-            Return LicenseInfo2.Current.IsTrial
+            Return Launcher.CurrentLicense.IsTrial
         End Function
 
         Public Sub ShowActivateSupportForm() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.ShowActivateSupportForm
             LicenseManager3.OpenRsitBuyPage()
-            WorkspaceState.CheckSupportDate()
+            WorkspaceState.InitializeLicense()
             WebBrowser.Navigate(PathHelper.DataExchangeHtmlPath)
             SetContextMenuItemForInputElement()
         End Sub
@@ -566,7 +566,7 @@ Namespace ManagerProcedureForms
             transferSettings.ProductEdition = WorkspaceState.ProductEdition
             transferSettings.SendKmForBidding = dataExchangeSett.SendKmForBidding
 
-            transferSettings.IsSendDebtorsDebt = Not LicenseInfo2.Current.IsTrial AndAlso Not LicenseInfo2.Current.IsSupportExpired AndAlso HasMimelioSubscription()
+            transferSettings.IsSendDebtorsDebt = Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired AndAlso HasMimelioSubscription()
             transferSettings.LoadControlPersons = dataExchangeSett.LoadControlPersons AndAlso HasMimelioSubscription()
 
             transferSettings.BackgroundTasksSettings = dataExchangeSett.BackgroundTasksSettings

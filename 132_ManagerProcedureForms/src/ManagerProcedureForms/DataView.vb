@@ -177,7 +177,7 @@ Namespace ManagerProcedureForms
         ' given the contact_id of an already stored contact. Cancelling that dialog therefore
         ' deletes the stored contact again.
         OBVEVO.Data.BO.ContactBO.Create(OrgDeptorDs)
-        AuditLogger.AddJournal(OrgDeptorDs, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId)
+        ContactController.AddLogsForDataSet(OrgDeptorDs, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId)
         If showEditor = True AndAlso
            editAfterCreate = True Then
           If (New ContactDialog(
@@ -187,7 +187,7 @@ Namespace ManagerProcedureForms
             ' This is the cancel path. The contact created above is removed, a matching deletion
             ' entry is journaled, and the caller receives Nothing instead of a row.
             OBVEVO.Data.BO.ContactBO.Delete(OrgDeptor.contact_id)
-            AuditLogger.AddJournal(OrgDeptorDs, "Удалена запись ", ManProcId)
+            ContactController.AddLogsForDataSet(OrgDeptorDs, "Удалена запись ", ManProcId)
             Return Nothing
           End If
         Else
@@ -299,7 +299,7 @@ Namespace ManagerProcedureForms
         ' As in ContactList2, the bank must exist in the database before ContactDialog is opened
         ' on its contact_id.
         OBVEVO.Data.BO.ContactBO.Create(ds)
-        AuditLogger.AddJournal(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId)
+        ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId)
         ' setAddress is only ever set from editAfterCreate, so at this point it equals
         ' editAfterCreate.
         If editAfterCreate Then
@@ -312,7 +312,7 @@ Namespace ManagerProcedureForms
             Return Bank
           Else
             OBVEVO.Data.BO.ContactBO.Delete(Bank.contact_id)
-            AuditLogger.AddJournal(ds, "Удалена запись ", ManProcId)
+            ContactController.AddLogsForDataSet(ds, "Удалена запись ", ManProcId)
             Return Nothing
           End If
         Else

@@ -42,7 +42,7 @@ Namespace ManagerProcedureForms
         Public ReadOnly Property HasSupportLicense As Boolean Implements IDebtorDebtBridge.HasSupportLicense
             Get
                 ' A trial licence never counts as supported, whatever its support expiry.
-                Return Not LicenseInfo2.Current.IsTrial AndAlso Not LicenseInfo2.Current.IsSupportExpired
+                Return Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired
             End Get
         End Property
 
@@ -93,7 +93,7 @@ Namespace ManagerProcedureForms
             ' Support info is refreshed before the check, so a support period renewed during the
             ' session is seen. If MaxSupportDate is already past, only the inactive-support dialog
             ' appears and no extract is requested.
-            WorkspaceState.RefreshSupportInfo()
+            WorkspaceState.InitializeLicense()
             If WorkspaceState.MaxSupportDate < Date.Now Then
                 Dim supportForm As New InactiveSupportForm() With {.StartPosition = FormStartPosition.CenterParent}
                 supportForm.ShowDialog(Nothing)
@@ -270,7 +270,7 @@ Namespace ManagerProcedureForms
                 Return authHelper.TryAuthByPassword(client, WorkspaceState.CurrentManagerId)
             Else
                 Dim licenseId As String = LicenseManager2.CurrentLicense.license_id
-                Dim workplaceKey As String = LicenseInfo2.Current.WorkplaceKey
+                Dim workplaceKey As String = Launcher.CurrentLicense.ContractNumber
                 Return authHelper.TryAuthByTokenWithManagerData(client, WorkspaceState.CurrentManagerId, licenseId, workplaceKey)
             End If
         End Function

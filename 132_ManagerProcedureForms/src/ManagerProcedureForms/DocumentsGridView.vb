@@ -113,9 +113,9 @@ Namespace ManagerProcedureForms
                 Color = Palette.LightGrayTone
             ElseIf Not dr.Isa_deadline_dateNull Then
                 Select Case dr.a_deadline_date
-                    Case Is < AMAState.BEGIN_WARN_DATE
+                    Case Is < AMAState.ToDate
                         Color = Palette.ErrorRed
-                    Case Is < AMAState.END_WARN_DATE
+                    Case Is < AMAState.ReminderDate
 
                         If ContentViewGrid.Grid.SelectedRows.IndexOf(e.DataRow) <> -1 Then
                             Color = Palette.White

@@ -67,7 +67,7 @@ Namespace ManagerProcedureForms
                     Dim transactionRun As IDbTransaction = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
                     Dim contactSpouse As ContactDS = ContactBO.GetById(ContactBO.CreateContactOnBasisManager(manager.Manager(0), transactionRun), transactionRun, Nothing)
                     contact = contactSpouse.Contact(0)
-                    AuditLogger.AddRecordInTimelineOfManagerProcedure(contactSpouse, "Создана запись ", m_TempRecords.ManProcId, Nothing)
+                    ContactController.AddLogsForDataSet(contactSpouse, "Создана запись ", m_TempRecords.ManProcId, Nothing)
                 Else
                     contact = cd(0)
                 End If

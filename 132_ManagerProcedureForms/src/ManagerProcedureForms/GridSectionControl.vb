@@ -250,7 +250,7 @@ Namespace ManagerProcedureForms
         ''' <remarks></remarks>
         Private Sub LoadGrid(ByVal resetGroups As Boolean)
             LogOptimize.InfoFormat("Начало загрузки грида для {0}", Me.GetType().Name)
-            Dim sectionSettings As SectionSettings = UserSettings.Instance.GetSafeSectionSettings(GridName, CreditorClaims.WorkspaceState.TabName)
+            Dim sectionSettings As SectionSettings = UserSettings.Instance.GetSafeSectionSettings(GridName, CreditorClaims.WorkspaceState.CachedTitle)
 
             'Если это первая загрузка заполняем фильтр по умолчанию
             If sectionSettings.Grid Is Nothing Then
@@ -335,7 +335,7 @@ Namespace ManagerProcedureForms
         Public Overrides Sub SaveSettings()
             If Not ContentViewState.CurrentGridSettings Is Nothing Then
                 ContentViewState.CurrentGridSettings.Save(ContentViewState.GridControl.Grid)
-                Dim sectionSettings As SectionSettings = UserSettings.Instance.GetSafeSectionSettings(GridName, CreditorClaims.WorkspaceState.TabName)
+                Dim sectionSettings As SectionSettings = UserSettings.Instance.GetSafeSectionSettings(GridName, CreditorClaims.WorkspaceState.CachedTitle)
                 sectionSettings.Grid = ContentViewState.CurrentGridSettings
                 ' An IOException while writing the layout is only logged, and the filters and the
                 ' settings file are still saved.
@@ -361,8 +361,8 @@ Namespace ManagerProcedureForms
         ''' </summary>
         ''' <remarks></remarks>
         Public Sub EnsureDefaultSettings()
-            Dim _gridSettings As GridSettings = UserSettings.Instance.GetGridSettings(GridName, CreditorClaims.WorkspaceState.TabName, "По умолчанию")
-            If _gridSettings Is Nothing Then _gridSettings = UserSettings.Instance.NewGridSettings(GridName, CreditorClaims.WorkspaceState.TabName, "По умолчанию", True)
+            Dim _gridSettings As GridSettings = UserSettings.Instance.GetGridSettings(GridName, CreditorClaims.WorkspaceState.CachedTitle, "По умолчанию")
+            If _gridSettings Is Nothing Then _gridSettings = UserSettings.Instance.NewGridSettings(GridName, CreditorClaims.WorkspaceState.CachedTitle, "По умолчанию", True)
             _gridSettings.DefaultSettings = DefaultGridSettings
             _gridSettings.Update()
 
@@ -381,8 +381,8 @@ Namespace ManagerProcedureForms
             If Not Me.DefaultGroups Is Nothing Then
                 Dim _member As GroupingInfo
                 For Each _member In Me.DefaultGroups
-                    _gridSettings = UserSettings.Instance.GetGridSettings(GridName, CreditorClaims.WorkspaceState.TabName, _member.Name)
-                    If _gridSettings Is Nothing Then _gridSettings = UserSettings.Instance.NewGridSettings(GridName, CreditorClaims.WorkspaceState.TabName, _member.Name, True)
+                    _gridSettings = UserSettings.Instance.GetGridSettings(GridName, CreditorClaims.WorkspaceState.CachedTitle, _member.Name)
+                    If _gridSettings Is Nothing Then _gridSettings = UserSettings.Instance.NewGridSettings(GridName, CreditorClaims.WorkspaceState.CachedTitle, _member.Name, True)
                     _gridSettings.DefaultSettings = DefaultGridSettings
                     _gridSettings.Update()
                     GridHelper.SetGroupGridInfo(_gridSettings, _member.Column)
@@ -397,7 +397,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Public ReadOnly Property DefaultGridSettings() As GridSettings
             Get
-                Dim _gridSettings As GridSettings = New GridSettings(GridName, CreditorClaims.WorkspaceState.TabName, "По умолчанию", True)
+                Dim _gridSettings As GridSettings = New GridSettings(GridName, CreditorClaims.WorkspaceState.CachedTitle, "По умолчанию", True)
                 GridHelper.FillGridSettings(_gridSettings, DefaultColumns)
                 GridHelper.SetGroupGridInfo(_gridSettings, DefaultGroupColumn)
                 Return _gridSettings
@@ -652,7 +652,7 @@ Namespace ManagerProcedureForms
         Private Sub SetFilterSettingsFromFilters(ByVal sectionSettings As SectionSettings)
             Try
                 If Not ContentViewState.CurrentFilter Is Nothing Then
-                    Dim _filterSettings As FilterSettings = UserSettings.Instance.GetSafeFilterSettings(GridName, ContentViewState.CurrentFilter.Name, CreditorClaims.WorkspaceState.TabName)
+                    Dim _filterSettings As FilterSettings = UserSettings.Instance.GetSafeFilterSettings(GridName, ContentViewState.CurrentFilter.Name, CreditorClaims.WorkspaceState.CachedTitle)
                     Dim _paramSettings As FilterParamSettings
 
                     ' The parameters of both filters go into one FilterSettings keyed by field id,

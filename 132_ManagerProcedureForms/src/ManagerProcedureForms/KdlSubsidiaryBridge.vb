@@ -212,18 +212,18 @@ Namespace ManagerProcedureForms
 
         Public Function GetSupportIsActive() As Boolean Implements ISubsidiaryBridge.GetSupportIsActive
             ' The support state is refreshed before MaxSupportDate is read.
-            WorkspaceState.CheckSupport()
+            WorkspaceState.InitializeLicense()
             ' Whole days are compared, so support ending today still counts as active.
             Return WorkspaceState.MaxSupportDate.Date.CompareTo(DateTime.Now.Date) >= 0
         End Function
 
         Public Sub ShowActivateSupportForm() Implements ISubsidiaryBridge.ShowActivateSupportForm
             LicenseManager3.OpenRsitBuyPage()
-            WorkspaceState.CheckSupport()
+            WorkspaceState.InitializeLicense()
         End Sub
 
         Public Function GetIsTrial() As Boolean Implements ISubsidiaryBridge.GetIsTrial
-            Return LicenseInfo2.LicenseState.IsTrial
+            Return Launcher.CurrentLicense.IsTrial
         End Function
 
         Public Sub OpenPacketRequest(manProcId As Guid, owner As Form) Implements ISubsidiaryBridge.OpenPacketRequest

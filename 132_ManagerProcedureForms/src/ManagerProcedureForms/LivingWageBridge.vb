@@ -46,7 +46,7 @@ Namespace ManagerProcedureForms
 
         Public ReadOnly Property IsUseNewUpdateMethod As Boolean Implements ILivingWageBridge.IsUseNewUpdateMethod
             Get
-                Return BO.DeptorBO.NeedUseNewMethod(LicenseState.LicenseState.D)
+                Return BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber)
             End Get
         End Property
 

@@ -120,8 +120,8 @@ Namespace ManagerProcedureForms
 			Try
 				Dim oScreen As Screen = Screen.FromHandle(Me.Handle)
 				' Example: a width of 1024 gives IsSmallScreen False and IsMediumScreen True.
-				LicenseInfo2.IsSmallScreen = (oScreen.Bounds.Width <= 800)
-				LicenseInfo2.IsMediumScreen = (oScreen.Bounds.Width <= 1280)
+				Launcher.IsSmallScreen = (oScreen.Bounds.Width <= 800)
+				Launcher.IsMediumScreen = (oScreen.Bounds.Width <= 1280)
 
 				Call OBVEVO.Data.DB.GetStatusDB()
 				' Goes to the admin form only when the database check fails and the state is not
@@ -137,7 +137,7 @@ Namespace ManagerProcedureForms
 				If OBVEVO.ServiceAdmin.AdminState.IsMoveData Then
 					Return StartupAction.RunFormAdmin
 				End If
-				Call WorkspaceState.VerifyState()
+				Call WorkspaceState.InitializeLicense()
 
 				Select Case WorkspaceState.GetStatusRegistred
 					Case OBVEVO.WorkContext.StatusRegistred.IsSupported
@@ -381,8 +381,8 @@ Namespace ManagerProcedureForms
 						Call OBVEVO.Data.BO.SystemBO.SetSystemTableValue("ISENTERPRISE", "TRUE")
 						Dim numOfManager As ArrayList = LicenseManager2.GetManagerList(True)
 						If numOfManager.Count > 0 Then
-							LicenseInfo2.CurrentLicense = CType(numOfManager(0), LicenseInfo)
-							If IsRegistrationValid(LicenseInfo2.CurrentLicense) = False Then Return
+							Launcher.CurrentLicense = CType(numOfManager(0), LicenseInfo)
+							If IsRegistrationValid(Launcher.CurrentLicense) = False Then Return
 						Else
 							OBVEVO.Common.Alert.Warning(Me, "Управляющий не найден в базе данных")
 							DialogResult = DialogResult.None
@@ -393,8 +393,8 @@ Namespace ManagerProcedureForms
 						If ob.Manager.Count > 0 Then
 							Try
 								Dim ms As OBVEVO.Data.ManagerDS.ManagerRow = ob.Manager(0)
-								LicenseInfo2.CurrentLicense = LicenseManager2.GetLicenseInfo(ms.lastname, ms.middlename, ms.firstname)
-								If IsRegistrationValid(LicenseInfo2.CurrentLicense) = False Then Return
+								Launcher.CurrentLicense = LicenseManager2.GetLicenseInfo(ms.lastname, ms.middlename, ms.firstname)
+								If IsRegistrationValid(Launcher.CurrentLicense) = False Then Return
 							Catch e1 As RecordNotFoundException
 								FLog.Error("Error", e1)
 								If Not LicenseManager2.HasLicense Then
@@ -412,8 +412,8 @@ Namespace ManagerProcedureForms
 						End If
 
 						' Debtor checks run only when the licence limits the number of debtors.
-						If LicenseInfo2.CurrentLicense.MaxDeptors > 0 Then
-							If Not (CheckDeptorLimit(LicenseInfo2.CurrentLicense.MaxDeptors, ob.Manager(0).manager_id)) Then
+						If Launcher.CurrentLicense.MaxDeptors > 0 Then
+							If Not (CheckDeptorLimit(Launcher.CurrentLicense.MaxDeptors, ob.Manager(0).manager_id)) Then
 								DialogResult = DialogResult.None
 								Return
 							End If
@@ -474,10 +474,10 @@ Namespace ManagerProcedureForms
 
 				' Runs for both editions, after CurrentLicense is set. On failure the whole
 				' application exits, not just this form.
-				If Not (Me.IsCanWorkOnTerminal(LicenseInfo2.CurrentLicense)) Then
+				If Not (Me.IsCanWorkOnTerminal(Launcher.CurrentLicense)) Then
 
 					' TerminalCount 0 means the licence allows no terminal copies at all.
-					If LicenseInfo2.CurrentLicense.TerminalCount = 0 Then
+					If Launcher.CurrentLicense.TerminalCount = 0 Then
 						OBVEVO.Common.Alert.Warning(Nothing, "Условия регистрации при работе LORDATEC на терминальных серверах изменились, для получения нового ключа обратитесь в службу технической поддержки." & vbCrLf & "Приложение будет закрыто.")
 					Else
 						OBVEVO.Common.Alert.Warning(Nothing, "Количество запущенных копий LORDATEC превысило допустимое лицензией значение." & vbCrLf & "Приложение будет закрыто.")
@@ -497,7 +497,7 @@ Namespace ManagerProcedureForms
 				End If
 				WorkspaceState.CachedTitle = OBVEVO.Data.DBCommon.StringDBValue(ma, "login")
 
-				WorkspaceState.CurrentAccessLevel = OBVEVO.Data.DBCommon.IntDBValue(ma, "accesslevel", 0)
+				WorkspaceState.AccessLevel = OBVEVO.Data.DBCommon.IntDBValue(ma, "accesslevel", 0)
 			Catch ex2 As Exception
 				' On any failure, a lost connection gets its own message. Other errors show the
 				' exception and keep the form open.
@@ -541,7 +541,7 @@ Namespace ManagerProcedureForms
 
 		Private Function CanRunMaintenance() As Boolean
 
-			If LicenseInfo2.CurrentLicense IsNot Nothing AndAlso Not LicenseInfo2.CurrentLicense.IsSupportExpired AndAlso Not LicenseInfo2.CurrentLicense.IsTrial AndAlso Not LicenseInfo2.CurrentLicense.IsExpired Then
+			If Launcher.CurrentLicense IsNot Nothing AndAlso Not Launcher.CurrentLicense.IsSupportExpired AndAlso Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsExpired Then
 				Return True
 			Else
 				Return False
@@ -598,9 +598,9 @@ Namespace ManagerProcedureForms
 			If ob.Manager.Count > 0 Then
 				Dim ms As OBVEVO.Data.ManagerDS.ManagerRow = ob.Manager(0)
 				FLog.InfoFormat("Manager: {0} {1} {2}", ms.lastname, ms.firstname, ms.middlename)
-				FLog.InfoFormat("RegisterInfo: {0} / {1} ", LicenseInfo2.CurrentLicense.ContractNumber, LicenseInfo2.CurrentLicense.ElrolorNumber)
+				FLog.InfoFormat("RegisterInfo: {0} / {1} ", Launcher.CurrentLicense.ContractNumber, Launcher.CurrentLicense.ElrolorNumber)
 				OptLog.InfoFormat("Manager: {0} {1} {2}", ms.lastname, ms.firstname, ms.middlename)
-				OptLog.InfoFormat("RegisterInfo: {0} / {1} ", LicenseInfo2.CurrentLicense.ContractNumber, LicenseInfo2.CurrentLicense.ElrolorNumber)
+				OptLog.InfoFormat("RegisterInfo: {0} / {1} ", Launcher.CurrentLicense.ContractNumber, Launcher.CurrentLicense.ElrolorNumber)
 			End If
 
 			FLog.InfoFormat("Version: {0}", Settings.Instance.PRODUCT_VERSION_FULL)

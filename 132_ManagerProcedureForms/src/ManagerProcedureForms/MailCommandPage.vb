@@ -78,17 +78,17 @@ Namespace ManagerProcedureForms
         Public Overrides Function CheckedCommand(ByVal sender As String) As Boolean
             Select Case sender
                 Case "MailInSection"
-                    Return AMAState.ftr = "MailInSection"
+                    Return AMAState.MailOutSectionKey = "MailInSection"
                 Case "MailOutSection"
-                    Return AMAState.ftr = "MailOutSection"
+                    Return AMAState.MailOutSectionKey = "MailOutSection"
                 Case "MailRegistrySection"
-                    Return AMAState.ftr = "MailRegistrySection"
+                    Return AMAState.MailOutSectionKey = "MailRegistrySection"
                 Case "MailAgreementSection"
-                    Return AMAState.ftr = "MailAgreementSection"
+                    Return AMAState.MailOutSectionKey = "MailAgreementSection"
                 Case "MailOrderSection"
-                    Return AMAState.ftr = "MailOrderSection"
+                    Return AMAState.MailOutSectionKey = "MailOrderSection"
                 Case "MailOtherSection"
-                    Return AMAState.ftr = "MailOtherSection"
+                    Return AMAState.MailOutSectionKey = "MailOtherSection"
 
                 Case Else
                     Return MyBase.CheckedCommand(sender)

@@ -171,33 +171,33 @@ Namespace ManagerProcedureForms
             ' The last-section comparison counts only while a procedure is selected. The entry
             ' flag or first loading forces a reload on their own, and VB Or evaluates every
             ' operand.
-            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.LastRegistrySection <> sSectionName) _
+            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.RegistryClaimSectionKey <> sSectionName) _
                 Or Me.AMAState.IsRegistrySectionEnter Or Me.AMAState.IsFirstLoading
         End Function
 
         Protected Function ShouldRefreshMailSection(ByVal sSectionName As String) As Boolean
-            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.LastMailSection <> sSectionName) _
+            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.MailOutSectionKey <> sSectionName) _
                 Or Me.AMAState.IsMailSectionEnter Or Me.AMAState.IsFirstLoading
         End Function
 
         Protected Function ShouldRefreshRegistryProcedure(ByVal sSectionName As String) As Boolean
-            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.LastRegistryProcedureSection <> sSectionName) _
+            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.RegistryClaimSectionKey <> sSectionName) _
                 Or Me.AMAState.IsRegistrySectionEnter Or Me.AMAState.IsFirstLoading
         End Function
 
         Protected Function ShouldRefreshRegistryCurSection(ByVal sSectionName As String) As Boolean
-            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.LastRegistryCurSection <> sSectionName) _
+            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.RegistryClaimCurSectionKey <> sSectionName) _
                 Or Me.AMAState.IsRegistryCurSectionEnter Or Me.AMAState.IsFirstLoading
         End Function
 
         Protected Function ShouldRefreshBuildingsSection(ByVal sSectionName As String) As Boolean
             ' Gated on a builder debtor instead of on a selected procedure.
-            Return (Me.AMAState.IsBuilderDeptor AndAlso Me.AMAState.LastBuildingsSection <> sSectionName) _
+            Return (Me.AMAState.IsBuilderDeptor AndAlso Me.AMAState.RegistryClaimBuildingsSectionKey <> sSectionName) _
                 Or Me.AMAState.IsRegistryBuildingsSectionEnter Or Me.AMAState.IsFirstLoading
         End Function
 
         Protected Function ShouldRefreshMassaProcedure(ByVal sSectionName As String) As Boolean
-            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.LastMassaSection <> sSectionName) _
+            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.MassaAllSectionKey <> sSectionName) _
                 Or Me.AMAState.IsMassaSectionEnter Or Me.AMAState.IsFirstLoading
         End Function
 
@@ -265,11 +265,11 @@ Namespace ManagerProcedureForms
 
         Protected Function ShouldRefreshMassaSection(ByVal sSectionName As String) As Boolean
             ' Unlike ShouldRefreshMassaProcedure, this does not require a selected procedure.
-            Return Me.AMAState.LastMassaSection <> sSectionName Or Me.AMAState.IsMassaSectionEnter Or Me.AMAState.IsFirstLoading
+            Return Me.AMAState.MassaAllSectionKey <> sSectionName Or Me.AMAState.IsMassaSectionEnter Or Me.AMAState.IsFirstLoading
         End Function
 
         Protected Function ShouldRefreshAccountingSection(ByVal sSectionName As String) As Boolean
-            Return Me.AMAState.LastAccountingSection <> sSectionName Or Me.AMAState.IsAccountingSectionEnter Or Me.AMAState.IsFirstLoading
+            Return Me.AMAState.AccountingSummarySectionKey <> sSectionName Or Me.AMAState.IsAccountingSectionEnter Or Me.AMAState.IsFirstLoading
         End Function
 
         Protected Function AlwaysEnabled(ByVal sSectionName As String) As Boolean
@@ -279,7 +279,7 @@ Namespace ManagerProcedureForms
         Protected Function ShouldRefreshCashOperations(ByVal sSectionName As String) As Boolean
             ' True whenever either the last registry-current section or the last accounting
             ' section differs from sSectionName.
-            Return Me.AMAState.LastRegistryCurSection <> sSectionName Or Me.AMAState.LastAccountingSection <> sSectionName Or Me.AMAState.IsCashOperationsSectionEnter Or Me.AMAState.IsFirstLoading
+            Return Me.AMAState.RegistryClaimCurSectionKey <> sSectionName Or Me.AMAState.AccountingSummarySectionKey <> sSectionName Or Me.AMAState.IsCashOperationsSectionEnter Or Me.AMAState.IsFirstLoading
         End Function
 
         Protected Function ShouldRefreshNonPhysicalSection(ByVal sSectionName As String) As Boolean
@@ -294,7 +294,7 @@ Namespace ManagerProcedureForms
                 Alert.Info(Me.AMAState.MainForm, "Данный вид собраний временно недоступен для процедур УД")
                 Return False
             End If
-            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.LastAssemblySection <> sSectionName) _
+            Return (Me.AMAState.IsProcedureSelected AndAlso Me.AMAState.AssemblyCreditorSectionKey <> sSectionName) _
                Or Me.AMAState.IsAssemblySectionEnter Or Me.AMAState.IsFirstLoading
         End Function
 
@@ -400,12 +400,12 @@ Namespace ManagerProcedureForms
                     If role IsNot Nothing Then
                         roleTitle = role.Role.Title
                     End If
-                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1} - {2})", CreditorClaims.WorkspaceState.CurrentManagerName, AMAState.ProjectGroup.Title, roleTitle)
+                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1} - {2})", CreditorClaims.WorkspaceState.CachedTitle, AMAState.ProjectGroup.Title, roleTitle)
                 Catch ex As Exception
-                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1})", CreditorClaims.WorkspaceState.CurrentManagerName, AMAState.ProjectGroup.Title)
+                    sb.AppendFormat("Помощник арбитражного управляющего ({0} - {1})", CreditorClaims.WorkspaceState.CachedTitle, AMAState.ProjectGroup.Title)
                 End Try
             Else
-                sb.AppendFormat("Помощник арбитражного управляющего ({0})", CreditorClaims.WorkspaceState.CurrentManagerName)
+                sb.AppendFormat("Помощник арбитражного управляющего ({0})", CreditorClaims.WorkspaceState.CachedTitle)
             End If
             If Settings.Instance.IsLocalDB Then
                 sb.Append(" [Автономный режим]")
@@ -441,7 +441,7 @@ Namespace ManagerProcedureForms
                 isDevelopersView = False
             End If
             Dim cCondition As Boolean
-            cCondition = IsProcedureOfType(AMAState.ProcedureID, DBCommon.ManagerProcedureType.DeceasedDebtor) AndAlso AMAState.LastAssemblySection <> "AssemblyCreditorSection"
+            cCondition = IsProcedureOfType(AMAState.ProcedureID, DBCommon.ManagerProcedureType.DeceasedDebtor) AndAlso AMAState.AssemblyCreditorSectionKey <> "AssemblyCreditorSection"
             Return isDevelopersView OrElse cCondition
         End Function
 
@@ -553,15 +553,15 @@ Namespace ManagerProcedureForms
 
         Private Sub LoadProcedureMenuItems()
             ProcedureDataCache.Instance.ClearData()
-            AMAState.CurrentProcedureList.Clear()
+            AMAState.ActivityItems.Clear()
             ' The first entry lists all active procedures with the filter a_done=0 and empty ids.
             ' Each procedure entry gets a "shortname: debtor" label and a filter on its procedure
             ' and debtor ids.
-            AMAState.CurrentProcedureList.Add(New LicenseRecord("Все активные процедуры…", CreditorClaims.WorkspaceState.CurrentManagerId, Guid.Empty, Guid.Empty, Guid.Empty, " a_done=0 "))
+            AMAState.ActivityItems.Add(New LicenseRecord("Все активные процедуры…", CreditorClaims.WorkspaceState.CurrentManagerId, Guid.Empty, Guid.Empty, Guid.Empty, " a_done=0 "))
             ' Closed procedures are excluded unless the show-closed setting is on.
             Dim mpds As ManagerProcedureDS = ManagerProcedureBO.GetByManagerIdWithOpenFilter(CreditorClaims.WorkspaceState.CurrentManagerId, Not Settings.Instance.AManagerProcedureShowClosed, Nothing)
             For Each mpRow As ManagerProcedureDS.ManagerProcedureRow In mpds.ManagerProcedure
-                AMAState.CurrentProcedureList.Add(New LicenseRecord(String.Format("{1}: {0}", mpRow.d_name, mpRow.p_shortname), mpRow.manager_id, mpRow.deptor_id, mpRow.procedure_id, mpRow.manproc_id, String.Format(" procedure_id='{0}' and deptor_id='{1}' ", mpRow.procedure_id, mpRow.deptor_id)))
+                AMAState.ActivityItems.Add(New LicenseRecord(String.Format("{1}: {0}", mpRow.d_name, mpRow.p_shortname), mpRow.manager_id, mpRow.deptor_id, mpRow.procedure_id, mpRow.manproc_id, String.Format(" procedure_id='{0}' and deptor_id='{1}' ", mpRow.procedure_id, mpRow.deptor_id)))
             Next
             ' With no current activity item the debtor and procedure are cleared, so nothing stays
             ' selected from the previous list.
@@ -606,7 +606,7 @@ Namespace ManagerProcedureForms
                 ' The admin form is made the application's main form before the current main
                 ' window closes.
                 GAppContext.Instance.MainForm = My.Forms.AdminForm
-                AMAState.IsTagEnabled = False
+                AMAState.IsInitialized = False
                 AMAState.MainForm.Close()
             End If
 

@@ -349,7 +349,7 @@ Partial Public Class MainController
                 ' application version equals the current one are dropped, the rest are sorted
                 ' newest first, and the newest is skipped. With 5.3, 5.2 and 5.1 left, 5.2 is
                 ' used. First throws when fewer than two releases remain after filtering.
-                _previewVersionRelease = (From rel In Global.CreditorClaims.WorkspaceState.nkr()
+                _previewVersionRelease = (From rel In Global.CreditorClaims.WorkspaceState.GetVersionReleases()
                      Where rel.APPVersion.Version <> g_CurrentDBApplication?.Version
                      Order By rel.APPVersion.Version Descending, rel.DBVersion.Version Descending
                      Skip 1
@@ -387,7 +387,7 @@ Partial Public Class MainController
     Public Sub ShowNormativeBase()
         ' Non-trial licences get the notice and the document base. Trial licences see only the
         ' inactive support form, and no statistic is sent.
-        If Not LicenseState.LicenseState.IsTrial Then
+        If Not Launcher.CurrentLicense.IsTrial Then
             Alert.Info(AMAState.MainForm, "Внимание! Обновление нормативной базы прекращено в сентябре 2024 года.")
             Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
             HelpSystem.ShowDocBase(1001)
@@ -453,7 +453,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowNormativeBaseOrHelp()
-        If Not LicenseState.LicenseState.IsTrial Then
+        If Not Launcher.CurrentLicense.IsTrial Then
             Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
             HelpSystem.ShowDocBase(HelpNavigator.TableOfContents)
 
@@ -626,7 +626,7 @@ Partial Public Class MainController
         Dim fp = New LoginForm3(True)
         fp.Show()
         GAppContext.Instance.MainForm = fp
-        AMAState.ftm = False
+        AMAState.IsInitialized = False
         AMAState.MainForm.Close()
     End Sub
 

@@ -46,7 +46,7 @@ Partial Public Class MainController
             End Using
 
         Else
-            _logger.Info($"Инициализация модуля ROSA - формирование заявки на открытие спецсчетов в ПАО ""Совкомбанк"". Выбранная процедура: {AMAState.DebtorShortName}, {DBCommon.GetShortCurrentProcedureName(AMAState.ProcedureType)}")
+            _logger.Info($"Инициализация модуля ROSA - формирование заявки на открытие спецсчетов в ПАО ""Совкомбанк"". Выбранная процедура: {AMAState.DebtorShortName}, {DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(AMAState.ProcedureID))}")
 
             Using ofd As New OpenFileDialog()
                 ofd.InitialDirectory = OBVEVO.Data.BO.FileStorageBO.GetAccountApplicationFolderPath()
@@ -97,7 +97,7 @@ Partial Public Class MainController
     Public Sub FormAccountOpeningRequest()
         DoSendStatisticToDatamart(DMStatisticSections.Account_Application)
 
-        _logger.Info($"Инициализация модуля ROSA - формирование заявки на открытие спецсчетов в ПАО ""Совкомбанк"". Выбранная процедура: {AMAState.DebtorShortName}, {DBCommon.GetShortCurrentProcedureName(AMAState.ProcedureType)}")
+        _logger.Info($"Инициализация модуля ROSA - формирование заявки на открытие спецсчетов в ПАО ""Совкомбанк"". Выбранная процедура: {AMAState.DebtorShortName}, {DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(AMAState.ProcedureID))}")
 
         Try
             ' The lambda captures this flag, so the check below knows whether a progress window

@@ -228,7 +228,7 @@ Namespace ManagerProcedureForms
 					isEnabled = AMAState.IsProcedureSelected
 				Case "ActionLog"
 					' Enabled only while frp equals 0.
-					isEnabled = LicenseState.LicenseState.frp = 0
+					isEnabled = Launcher.AppType = 0
 				Case "ServiceElrolorReceivingDemand"
 					isEnabled = AMAState.IsDebtorProcedureSelected AndAlso IsAMA
 				Case "ServiceFedresursArbitralDecree"

@@ -107,7 +107,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "ActionSection"
         ' This dispatches to the last action subsection shown. The subsection methods set
         ' currentActionSection, so the root section reopens where the user left it.
-        DoCommand(AMAState.currentActionSection)
+        DoCommand(AMAState.ActionNameSectionKey)
         AMAState.IsActionSectionEnter = False
         DoCommand("StateChanged")
     End Sub
@@ -117,7 +117,7 @@ Partial Public Class MainController
         ' Each subsection sets its controller and view before LoadContentView, and records itself
         ' as the action section to reopen.
         m_Inst = New ActionNameController(View)
-        AMAState.currentActionSection = "ActionNameSection"
+        AMAState.ActionNameSectionKey = "ActionNameSection"
         AMAState.ContentView = New DocumentsGridView()
         LoadContentView()
     End Sub
@@ -125,7 +125,7 @@ Partial Public Class MainController
     Public Sub ShowActionGroupSection()
         AMAState.CurrentSection = "ActionGroupSection"
         m_Inst = New ActionGroupController(View)
-        AMAState.currentActionSection = "ActionGroupSection"
+        AMAState.ActionNameSectionKey = "ActionGroupSection"
         AMAState.ContentView = New ActionGroupContentView()
         LoadContentView()
     End Sub
@@ -135,7 +135,7 @@ Partial Public Class MainController
             AMAState.IsContactSectionEnter = True
         End If
         AMAState.CurrentSection = "ContactSection"
-        DoCommand(AMAState.currentContactSection)
+        DoCommand(AMAState.ContactSectionKey)
         AMAState.IsContactSectionEnter = False
         DoCommand("StateChanged")
     End Sub
@@ -143,7 +143,7 @@ Partial Public Class MainController
     Public Sub ShowContactSectionByType()
         AMAState.CurrentSection = "ContactSectionByType"
         m_Inst = New ContactByTypeController(View)
-        AMAState.currentContactSection = "ContactSectionByType"
+        AMAState.ContactSectionKey = "ContactSectionByType"
         AMAState.ContentView = New ContactByTypeContentView()
         LoadContentView()
     End Sub
@@ -151,7 +151,7 @@ Partial Public Class MainController
     Public Sub ShowContactSectionByProcedure()
         AMAState.CurrentSection = "ContactSectionByProcedure"
         m_Inst = New ContactByProcedureController(View)
-        AMAState.currentContactSection = "ContactSectionByProcedure"
+        AMAState.ContactSectionKey = "ContactSectionByProcedure"
         AMAState.ContentView = New ContactByProcedureContentView()
         LoadContentView()
     End Sub
@@ -166,17 +166,17 @@ Partial Public Class MainController
         ' remembered subsection, including committee, worker or electronic meetings, falls back to
         ' the creditor section. The Guid.Empty test stops IsPhysical from being called when no
         ' procedure is selected.
-        If AMAState.currentAssemblySection = "AssemblyDevelopers" AndAlso AMAState.ProcedureID <> Guid.Empty AndAlso Not DBCommon.ProcedureForPhysical(AMAState.ProcedureID) _
-            AndAlso Not AMAState.ProcedureType.Equals(DBCommon.ManagerProcedureType.ObservationNew) _
-            AndAlso Not AMAState.ProcedureType.Equals(DBCommon.ManagerProcedureType.Observation) Then
+        If AMAState.AssemblyCreditorSectionKey = "AssemblyDevelopers" AndAlso AMAState.ProcedureID <> Guid.Empty AndAlso Not DBCommon.ProcedureForPhysical(AMAState.ProcedureID) _
+            AndAlso Not DBCommon.GetProcedureType(AMAState.ProcedureID).Equals(DBCommon.ManagerProcedureType.ObservationNew) _
+            AndAlso Not DBCommon.GetProcedureType(AMAState.ProcedureID).Equals(DBCommon.ManagerProcedureType.Observation) Then
             AMAState.CurrentSection = "AssemblyDevelopers"
-            AMAState.currentAssemblySection = "AssemblyDevelopers"
+            AMAState.AssemblyCreditorSectionKey = "AssemblyDevelopers"
         Else
             AMAState.CurrentSection = "AssemblyCreditorSection"
-            AMAState.currentAssemblySection = "AssemblyCreditorSection"
+            AMAState.AssemblyCreditorSectionKey = "AssemblyCreditorSection"
         End If
         ' This dispatches on CurrentSection, which the branch above has set equal to
-        ' currentAssemblySection.
+        ' AssemblyCreditorSectionKey.
         DoCommand(AMAState.CurrentSection)
         AMAState.IsAssemblySectionEnter = False
         DoCommand("StateChanged")
@@ -184,7 +184,7 @@ Partial Public Class MainController
 
     Public Sub ShowAssemblyCreditorSection()
         AMAState.CurrentSection = "AssemblyCreditorSection"
-        AMAState.currentAssemblySection = "AssemblyCreditorSection"
+        AMAState.AssemblyCreditorSectionKey = "AssemblyCreditorSection"
         m_Inst = New AssemblyController(View)
         ' Creditor, committee, worker and developers meetings all use AssemblyController with the
         ' same content view. They differ only in the section name stored in AMAState.
@@ -194,7 +194,7 @@ Partial Public Class MainController
 
     Public Sub ShowElectronicMeetingSection()
         AMAState.CurrentSection = "«Перейти в раздел электронных собраний кредиторов»"
-        AMAState.currentAssemblySection = "«Перейти в раздел электронных собраний кредиторов»"
+        AMAState.AssemblyCreditorSectionKey = "«Перейти в раздел электронных собраний кредиторов»"
         m_Inst = New OBVEVO.ElectrSKController(View, Me)
         AMAState.ContentView = New OBVEVO.ElectroSKContentView()
         ' The statistic is sent before the view loads, so it is recorded even if loading fails.
@@ -204,7 +204,7 @@ Partial Public Class MainController
 
     Public Sub ShowAssemblyCommitteeCreditorSection()
         AMAState.CurrentSection = "AssemblyCommitteeCreditorSection"
-        AMAState.currentAssemblySection = "AssemblyCommitteeCreditorSection"
+        AMAState.AssemblyCreditorSectionKey = "AssemblyCommitteeCreditorSection"
         m_Inst = New AssemblyController(View)
         AMAState.ContentView = New Global.Assembly.Views.AssemblyContentView()
         LoadContentView()
@@ -212,7 +212,7 @@ Partial Public Class MainController
 
     Public Sub ActionGroupContentView()
         AMAState.CurrentSection = "AssemblyWorkerSection"
-        AMAState.currentAssemblySection = "AssemblyWorkerSection"
+        AMAState.AssemblyCreditorSectionKey = "AssemblyWorkerSection"
         m_Inst = New AssemblyController(View)
         AMAState.ContentView = New Global.Assembly.Views.AssemblyContentView()
         LoadContentView()
@@ -220,7 +220,7 @@ Partial Public Class MainController
 
     Public Sub ShowAssemblyDevelopersSection()
         AMAState.CurrentSection = "AssemblyDevelopers"
-        AMAState.currentAssemblySection = "AssemblyDevelopers"
+        AMAState.AssemblyCreditorSectionKey = "AssemblyDevelopers"
         m_Inst = New AssemblyController(View)
         AMAState.ContentView = New Global.Assembly.Views.AssemblyContentView()
         LoadContentView()
@@ -229,7 +229,7 @@ Partial Public Class MainController
     Public Sub ShowPersonalItemList()
         AMAState.CurrentSection = "PersonalItemList"
         m_Inst = New PersonalItemController(View)
-        AMAState.currentMassaSection = "PersonalItemList"
+        AMAState.MassaAllSectionKey = "PersonalItemList"
         AMAState.ContentView = New Global.Assembly.Views.PersonalItemPage()
         LoadContentView()
     End Sub
@@ -255,7 +255,7 @@ Partial Public Class MainController
 
         AMAState.CurrentSection = "Auction"
         m_Inst = New AuctionWorkflowController(View)
-        AMAState.currentMassaSection = "Auction"
+        AMAState.MassaAllSectionKey = "Auction"
         AMAState.ContentView = New AuctionView()
         LoadContentView()
     End Sub
@@ -266,7 +266,7 @@ Partial Public Class MainController
 
         AMAState.CurrentSection = "Auction2"
         m_Inst = New OBVEVO.Auction2Controller(View)
-        AMAState.currentMassaSection = "Auction2"
+        AMAState.MassaAllSectionKey = "Auction2"
         AMAState.ContentView = New OBVEVO.Auction2ContentView()
         LoadContentView()
     End Sub
@@ -283,7 +283,7 @@ Partial Public Class MainController
             AMAState.IsRegistrySectionEnter = True
         End If
         AMAState.CurrentSection = "RegistrySection"
-        DoCommand(AMAState.currentRegistrySection)
+        DoCommand(AMAState.RegistryClaimSectionKey)
         AMAState.IsRegistrySectionEnter = False
         DoCommand("StateChanged")
     End Sub
@@ -291,7 +291,7 @@ Partial Public Class MainController
     Public Sub ShowRegistryClaimSection()
         AMAState.CurrentSection = "RegistryClaimSection"
         m_Inst = New RegistryClaimController(View)
-        AMAState.currentRegistrySection = "RegistryClaimSection"
+        AMAState.RegistryClaimSectionKey = "RegistryClaimSection"
         AMAState.ContentView = New RegistryClaimContentView()
         LoadContentView()
     End Sub
@@ -299,7 +299,7 @@ Partial Public Class MainController
     Public Sub ShowRegistryCreditorSection()
         AMAState.CurrentSection = "RegistryCreditorSection"
         m_Inst = New RegistryCreditorController(View)
-        AMAState.currentRegistrySection = "RegistryCreditorSection"
+        AMAState.RegistryClaimSectionKey = "RegistryCreditorSection"
         AMAState.ContentView = New RegistryCreditorContentView()
         LoadContentView()
     End Sub
@@ -309,9 +309,9 @@ Partial Public Class MainController
             AMAState.IsRegistryCurSectionEnter = True
         End If
         AMAState.CurrentSection = "RegistryCurSection"
-        ' This dispatches on currentRegistryItem, which only ShowRegistryClaimCurSection and
+        ' This dispatches on RegistryClaimCurSectionKey, which only ShowRegistryClaimCurSection and
         ' ShowRegistryCreditorCurSection set.
-        DoCommand(AMAState.currentRegistryItem)
+        DoCommand(AMAState.RegistryClaimCurSectionKey)
         AMAState.IsRegistryCurSectionEnter = False
         DoCommand("StateChanged")
     End Sub
@@ -319,9 +319,9 @@ Partial Public Class MainController
     Public Sub ShowRegistryClaimCurSection()
         AMAState.CurrentSection = "RegistryClaimCurSection"
         m_Inst = New CreditorClaimController(View)
-        AMAState.currentRegistryItem = "RegistryClaimCurSection"
+        AMAState.RegistryClaimCurSectionKey = "RegistryClaimCurSection"
         ' This also becomes the cash-operations target, so ShowCashOperationsSection returns here.
-        AMAState.currentCashSection = "RegistryClaimCurSection"
+        AMAState.AccountingSummaryReportKey = "RegistryClaimCurSection"
         AMAState.ContentView = New CreditorClaimView()
         LoadContentView()
     End Sub
@@ -329,8 +329,8 @@ Partial Public Class MainController
     Public Sub ShowRegistryCreditorCurSection()
         AMAState.CurrentSection = "RegistryCreditorCurSection"
         m_Inst = New RegistryCreditorCurController(View)
-        AMAState.currentRegistryItem = "RegistryCreditorCurSection"
-        AMAState.currentCashSection = "RegistryCreditorCurSection"
+        AMAState.RegistryClaimCurSectionKey = "RegistryCreditorCurSection"
+        AMAState.AccountingSummaryReportKey = "RegistryCreditorCurSection"
         AMAState.ContentView = New RegistryCreditorCurContentView()
         LoadContentView()
     End Sub
@@ -340,7 +340,7 @@ Partial Public Class MainController
             AMAState.IsRegistryBuildingsSectionEnter = True
         End If
         AMAState.CurrentSection = "RegistryBuildingsSection"
-        DoCommand(AMAState.currentRegistryBuildings)
+        DoCommand(AMAState.RegistryClaimBuildingsSectionKey)
         AMAState.IsRegistryBuildingsSectionEnter = False
         DoCommand("StateChanged")
     End Sub
@@ -348,7 +348,7 @@ Partial Public Class MainController
     Public Sub ShowRegistryObjectBuildingsSection()
         AMAState.CurrentSection = "RegistryObjectBuildingsSection"
         m_Inst = New RegistryObjectBuildingsController(View)
-        AMAState.currentRegistryBuildings = "RegistryObjectBuildingsSection"
+        AMAState.RegistryClaimBuildingsSectionKey = "RegistryObjectBuildingsSection"
         AMAState.ContentView = New RegistryObjectBuildingsContentView()
         LoadContentView()
     End Sub
@@ -356,7 +356,7 @@ Partial Public Class MainController
     Public Sub ShowRegistryClaimBuildingsSection()
         AMAState.CurrentSection = "RegistryClaimBuildingsSection"
         m_Inst = New RegistryClaimBuildingsController(View)
-        AMAState.currentRegistryBuildings = "RegistryClaimBuildingsSection"
+        AMAState.RegistryClaimBuildingsSectionKey = "RegistryClaimBuildingsSection"
         AMAState.ContentView = New RegistryClaimBuildingsContentView()
         LoadContentView()
     End Sub
@@ -364,7 +364,7 @@ Partial Public Class MainController
     Public Sub ShowRegistryCreditorBuildingsSection()
         AMAState.CurrentSection = "RegistryCreditorBuildingsSection"
         m_Inst = New RegistryCreditorBuildingsController(View)
-        AMAState.currentRegistryBuildings = "RegistryCreditorBuildingsSection"
+        AMAState.RegistryClaimBuildingsSectionKey = "RegistryCreditorBuildingsSection"
         AMAState.ContentView = New RegistryCreditorBuildingsContentView()
         LoadContentView()
     End Sub
@@ -374,7 +374,7 @@ Partial Public Class MainController
             AMAState.IsMailSectionEnter = True
         End If
         AMAState.CurrentSection = "MailSection"
-        DoCommand(AMAState.currentMailSection)
+        DoCommand(AMAState.MailOutSectionKey)
         AMAState.IsMailSectionEnter = False
         DoCommand("StateChanged")
     End Sub
@@ -382,7 +382,7 @@ Partial Public Class MainController
     Public Sub ShowMailInSection()
         AMAState.CurrentSection = "MailInSection"
         m_Inst = New MailInController(View)
-        AMAState.currentMailSection = "MailInSection"
+        AMAState.MailOutSectionKey = "MailInSection"
         AMAState.ContentView = New MailInGridView()
         LoadContentView()
     End Sub
@@ -390,7 +390,7 @@ Partial Public Class MainController
     Public Sub ShowMailOutSection()
         AMAState.CurrentSection = "MailOutSection"
         m_Inst = New Global.Exchange.MailOutController(View)
-        AMAState.currentMailSection = "MailOutSection"
+        AMAState.MailOutSectionKey = "MailOutSection"
         AMAState.ContentView = New Global.b.MailOutContentView()
         LoadContentView()
     End Sub
@@ -398,7 +398,7 @@ Partial Public Class MainController
     Public Sub ShowMailRegistrySection()
         AMAState.CurrentSection = "MailRegistrySection"
         m_Inst = New Global.Assembly.Views.MailRegistryController(View)
-        AMAState.currentMailSection = "MailRegistrySection"
+        AMAState.MailOutSectionKey = "MailRegistrySection"
         AMAState.ContentView = New Global.b.MailRegistryContentView()
         LoadContentView()
     End Sub
@@ -406,7 +406,7 @@ Partial Public Class MainController
     Public Sub ShowMailAgreementSection()
         AMAState.CurrentSection = "MailAgreementSection"
         m_Inst = New MailAgreementController(View)
-        AMAState.currentMailSection = "MailAgreementSection"
+        AMAState.MailOutSectionKey = "MailAgreementSection"
         AMAState.ContentView = New Global.b.MailAgreementContentView()
         LoadContentView()
     End Sub
@@ -414,7 +414,7 @@ Partial Public Class MainController
     Public Sub ShowMailOrderSection()
         AMAState.CurrentSection = "MailOrderSection"
         m_Inst = New MailOrderController(View)
-        AMAState.currentMailSection = "MailOrderSection"
+        AMAState.MailOutSectionKey = "MailOrderSection"
         AMAState.ContentView = New MailOrderContentView()
         LoadContentView()
     End Sub
@@ -422,7 +422,7 @@ Partial Public Class MainController
     Public Sub ShowMailOtherSection()
         AMAState.CurrentSection = "MailOtherSection"
         m_Inst = New MailOtherController(View)
-        AMAState.currentMailSection = "MailOtherSection"
+        AMAState.MailOutSectionKey = "MailOtherSection"
         AMAState.ContentView = New MailOtherContentView()
         LoadContentView()
     End Sub
@@ -450,7 +450,7 @@ Partial Public Class MainController
     Public Sub ShowMassaAllByGroupSection()
         AMAState.CurrentSection = "MassaAllSectionByGroup"
         m_Inst = New MassaByGroupController(View)
-        AMAState.currentMassaSection = "MassaAllSectionByGroup"
+        AMAState.MassaAllSectionKey = "MassaAllSectionByGroup"
         AMAState.ContentView = New MassaByGroupContentView()
         LoadContentView()
     End Sub
@@ -458,7 +458,7 @@ Partial Public Class MainController
     Public Sub ShowMassaAllByListSection()
         AMAState.CurrentSection = "MassaAllSectionByList"
         m_Inst = New MassaByListController(View)
-        AMAState.currentMassaSection = "MassaAllSectionByList"
+        AMAState.MassaAllSectionKey = "MassaAllSectionByList"
         AMAState.ContentView = New MassaByListContentView()
         LoadContentView()
     End Sub
@@ -466,7 +466,7 @@ Partial Public Class MainController
     Public Sub ShowMassaDeptorsPropertySection()
         AMAState.CurrentSection = "MassaDeptorsPropertySection"
         m_Inst = New MassaDeptorsPropertyController(View)
-        AMAState.currentMassaSection = "MassaDeptorsPropertySection"
+        AMAState.MassaAllSectionKey = "MassaDeptorsPropertySection"
         AMAState.ContentView = New MassaDeptorsPropertyContentView()
         LoadContentView()
     End Sub
@@ -483,7 +483,7 @@ Partial Public Class MainController
             AMAState.IsAccountingSectionEnter = True
         End If
         AMAState.CurrentSection = "AccountingSection"
-        DoCommand(AMAState.currentAccountingSection)
+        DoCommand(AMAState.AccountingSummarySectionKey)
         AMAState.IsAccountingSectionEnter = False
         DoCommand("StateChanged")
     End Sub
@@ -493,9 +493,9 @@ Partial Public Class MainController
             AMAState.IsCashOperationsSectionEnter = True
         End If
         AMAState.CurrentSection = "CashOperationsSection"
-        ' currentCashSection is written by the accounting and current-registry subsections. This
+        ' AccountingSummaryReportKey is written by the accounting and current-registry subsections. This
         ' root therefore reopens whichever of them was shown last.
-        DoCommand(AMAState.currentCashSection)
+        DoCommand(AMAState.AccountingSummaryReportKey)
         AMAState.IsCashOperationsSectionEnter = False
         DoCommand("StateChanged")
     End Sub
@@ -503,8 +503,8 @@ Partial Public Class MainController
     Public Sub ShowAccountingAllSection()
         AMAState.CurrentSection = "AccountingAllSection"
         m_Inst = New AccountingAllController(View)
-        AMAState.currentAccountingSection = "AccountingAllSection"
-        AMAState.currentCashSection = "AccountingAllSection"
+        AMAState.AccountingSummarySectionKey = "AccountingAllSection"
+        AMAState.AccountingSummaryReportKey = "AccountingAllSection"
         AMAState.ContentView = New AccountingAllView()
         LoadContentView()
     End Sub
@@ -512,8 +512,8 @@ Partial Public Class MainController
     Public Sub ShowAccountingSummarySection()
         AMAState.CurrentSection = "AccountingSummarySection"
         m_Inst = New AccountingSummaryController(View)
-        AMAState.currentAccountingSection = "AccountingSummarySection"
-        AMAState.currentCashSection = "AccountingSummarySection"
+        AMAState.AccountingSummarySectionKey = "AccountingSummarySection"
+        AMAState.AccountingSummaryReportKey = "AccountingSummarySection"
         AMAState.ContentView = New AccountingSummaryContentView()
         LoadContentView()
     End Sub
@@ -521,8 +521,8 @@ Partial Public Class MainController
     Public Sub ShowAccountingIncomeSection()
         AMAState.CurrentSection = "AccountingIncomeSection"
         m_Inst = New AccountingIncomeController(View)
-        AMAState.currentAccountingSection = "AccountingIncomeSection"
-        AMAState.currentCashSection = "AccountingIncomeSection"
+        AMAState.AccountingSummarySectionKey = "AccountingIncomeSection"
+        AMAState.AccountingSummaryReportKey = "AccountingIncomeSection"
         AMAState.ContentView = New AccountingIncomeGrid()
         LoadContentView()
     End Sub
@@ -530,8 +530,8 @@ Partial Public Class MainController
     Public Sub ShowAccountingOutcomeSection()
         AMAState.CurrentSection = "AccountingOutcomeSection"
         m_Inst = New AccountingOutcomeController(View)
-        AMAState.currentAccountingSection = "AccountingOutcomeSection"
-        AMAState.currentCashSection = "AccountingOutcomeSection"
+        AMAState.AccountingSummarySectionKey = "AccountingOutcomeSection"
+        AMAState.AccountingSummaryReportKey = "AccountingOutcomeSection"
         AMAState.ContentView = New AccountingOutcomeGrid()
         LoadContentView()
     End Sub
@@ -542,7 +542,7 @@ Partial Public Class MainController
         End If
 
         AMAState.CurrentSection = "AnalyticsSection"
-        DoCommand(AMAState.currentAnalyticsSection)
+        DoCommand(AMAState.AnalyticsProfileKey)
         AMAState.IsAnalyticsSectionEnter = False
         DoCommand("StateChanged")
     End Sub
@@ -550,7 +550,7 @@ Partial Public Class MainController
     Public Sub ShowAnalyticsProfile()
         AMAState.CurrentSection = "AnalyticsProfile"
         m_Inst = New Global.Hashing.ProfileController(View)
-        AMAState.currentAnalyticsSection = "AnalyticsProfile"
+        AMAState.AnalyticsProfileKey = "AnalyticsProfile"
         AMAState.ContentView = New Global.App.Analytics.Requests.RequestSentBrowserPage()
         LoadContentView()
     End Sub
@@ -558,7 +558,7 @@ Partial Public Class MainController
     Public Sub ShowAnalyticsRequestHistory()
         AMAState.CurrentSection = "AnalyticsRequestHistoryWEB"
         m_Inst = New Global.Accounting.RequestHistoryController(View)
-        AMAState.currentAnalyticsSection = "AnalyticsRequestHistoryWEB"
+        AMAState.AnalyticsProfileKey = "AnalyticsRequestHistoryWEB"
         AMAState.ContentView = New Global.App.Analytics.History.RequestHistoryPage()
         LoadContentView()
     End Sub
@@ -566,7 +566,7 @@ Partial Public Class MainController
     Public Sub ShowAnalyticsCardIndex()
         AMAState.CurrentSection = "AnalyticsCardIndex"
         m_Inst = New Global.Accounting.CardIndexController(View)
-        AMAState.currentAnalyticsSection = "AnalyticsCardIndex"
+        AMAState.AnalyticsProfileKey = "AnalyticsCardIndex"
         AMAState.ContentView = New Global.App.Analytics.CardIndex.CardIndexPage()
         LoadContentView()
     End Sub
@@ -610,7 +610,7 @@ Partial Public Class MainController
         End If
         Dim isExpired As Boolean = (CreditorClaims.WorkspaceState.MaxSupportDate >= DateTime.Now)
         Dim manProcID As Guid = AMAState.ManProcId
-        Dim formBankruptcyPetitionPhysical As New FormBankruptcyPetitionPhysical(manProcID, AddressOf PrintPetition.PrintPetition, AddressOf PrintPetition.OpenDocument, isExpired, AddressOf View.CallSupportPage, BO.DeptorBO.NeedUseNewMethod(LicenseState.LicenseState.DebtorId))
+        Dim formBankruptcyPetitionPhysical As New FormBankruptcyPetitionPhysical(manProcID, AddressOf PrintPetition.PrintPetition, AddressOf PrintPetition.OpenDocument, isExpired, AddressOf View.CallSupportPage, BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
 
         ' The statistic is sent before the dialog opens, so it is counted even when the user
         ' cancels.
@@ -711,7 +711,7 @@ Partial Public Class MainController
             End If
             ' Any one of these three license states stops the launch and shows the
             ' inactive-support form instead.
-            If LicenseState.LicenseState.IsSupportExpired OrElse LicenseState.LicenseState.IsTrial OrElse LicenseState.LicenseState.IsExpired Then
+            If Launcher.CurrentLicense.IsSupportExpired OrElse Launcher.CurrentLicense.IsTrial OrElse Launcher.CurrentLicense.IsExpired Then
                 Dim supportForm As New InactiveSupportForm()
                 supportForm.ShowDialog(mainForm)
                 Exit Sub

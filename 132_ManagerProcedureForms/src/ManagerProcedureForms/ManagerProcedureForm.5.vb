@@ -264,7 +264,7 @@ Partial Public Class ManagerProcedureForm
         If contactDt.Rows.Count = 0 Then
             Dim trans = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
             Dim contactData = ContactBO.GetById(ContactBO.CreateContactOnBasisManager(ds.Manager(0), trans), trans, Nothing)
-            AuditLogger.A(contactData, "Создана запись ", _manProcId, Nothing)
+            ContactController.AddLogsForDataSet(contactData, "Создана запись ", _manProcId, Nothing)
             claimContact = contactData.Contact(0)
         Else
             claimContact = contactDt(0)

@@ -268,7 +268,7 @@ Namespace ManagerProcedureForms
         Public Function GetSupportActive() As String Implements IManagerReportPreviewExternal.GetSupportActive
             ' The support date is refreshed before the comparison. Support counts as active
             ' through the whole last day, because only the date parts are compared.
-            WorkspaceState.MaxSupportDateGetExecute()
+            WorkspaceState.InitializeLicense()
             Return JsonConvert.SerializeObject(WorkspaceState.MaxSupportDate.Date >= Date.Now.Date)
         End Function
 
@@ -1506,7 +1506,7 @@ Namespace ManagerProcedureForms
             ' name.
             Dim isTestAU As Boolean = CBool(IIf(ManagerBO.GetManagerName(ManagerProcedureBO.GetByManProcId(managerProcedureId).ManagerProcedure.FirstOrDefault.manager_id, False, Nothing, False, Nothing).Equals("Тестов Тест Тестович"), True, False))
 
-            If LicenseState.LicenseState.IsTrial Then
+            If Launcher.CurrentLicense.IsTrial Then
                 If isTestAU Then
                     Dim watermarkedPdfPath = ComBO.GeneratePdfWithWatermark(pdfFileName)
                     ' The watermarked copy replaces the original file. Deleting the temporary copy

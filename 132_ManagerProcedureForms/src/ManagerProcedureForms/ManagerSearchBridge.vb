@@ -592,7 +592,7 @@ Namespace ManagerProcedureForms
 				_form.Visible = False
 				_form.Close()
 				_form.DialogResult = DialogResult.Cancel
-				WorkspaceState.nks()
+				WorkspaceState.InitializeLicense()
 				LicenseManager3.A(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
 			End If
 			Return _verifyConfirmCodeResult
@@ -1137,7 +1137,7 @@ Namespace ManagerProcedureForms
 #End Region
 
 		''' <summary>
-		''' On success, this does the same handover as verifyConfirmCode, but without WorkspaceState.nks.
+		''' On success, this does the same handover as verifyConfirmCode, but without WorkspaceState.InitializeLicense.
 		''' </summary>
 		Public Function transferWorkplace(ByVal code As String) As Boolean Implements IBridgeManagerSearch.transferWorkplace
 			Dim worker As New BackgroundWorker

@@ -552,7 +552,7 @@ Public Class OutcomeForm
                 Dim _manager_contact_id = ContactBO.CreateContactOnBasisManager(ManagerBO.GetById(WorkspaceState.CurrentManagerId).Manager(0), Nothing)
                 arbitrCont = ContactBO.GetById(_manager_contact_id, Nothing, Nothing)
                 m_ContactID = arbitrCont.Contact(0).contact_id
-                AuditLogger.Write(arbitrCont, "Создана запись ", m_ManagerProcedureId, Nothing)
+                ContactController.AddLogsForDataSet(arbitrCont, "Создана запись ", m_ManagerProcedureId, Nothing)
             End If
             DBCommon.SetDbValue(c_claim, "claim", _claim + ", оплата за счет средств АУ", DBCommon.DBTypeEnum.String)
         Else

@@ -161,7 +161,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Function GetContractNumber() As String Implements IModuleRsemBridge.GetContractNumber
-            Return LicenseInfo2.Current.ContractNumber
+            Return Launcher.CurrentLicense.ContractNumber
         End Function
     End Class
 

@@ -193,7 +193,7 @@ Public Class PacketRequestBridge
     ''' today still counts as active.
     ''' </summary>
     Public Function GetSupportIsActive() As Boolean Implements IPacketRequestBridge.GetSupportIsActive
-        WorkspaceState.GetMaxSupportDate()
+        WorkspaceState.InitializeLicense()
         Return (WorkspaceState.MaxSupportDate.Date >= Date.Now.Date)
     End Function
 
@@ -329,7 +329,7 @@ Public Class PacketRequestBridge
     ''' </summary>
     Public Function TryStartMIRENORUtil(archivePath As String, Optional progress As Action(Of String) = Nothing) As Boolean Implements IPacketRequestBridge.TryStartMIRENORUtil
         Dim isStarted = False
-        If Not (OBVEVO.Common.Common.g_IsLite OrElse LicenseInfo2.LicenseState.IsSupportExpired OrElse LicenseInfo2.LicenseState.IsTrial OrElse LicenseInfo2.LicenseState.IsExpired) Then
+        If Not (OBVEVO.Common.Common.g_IsLite OrElse Launcher.CurrentLicense.IsSupportExpired OrElse Launcher.CurrentLicense.IsTrial OrElse Launcher.CurrentLicense.IsExpired) Then
             If progress IsNot Nothing Then
                 progress("Запуск утилиты подготовки писем для сервиса ""Отправка"" Почты России...")
             End If
@@ -1282,7 +1282,7 @@ Public Class PacketRequestBridge
 
     Public Sub ShowActivateSupportForm() Implements IPacketRequestBridge.ShowActivateSupportForm
         LicenseManager3.OpenDordadorBuyPage()
-        WorkspaceState.GetMaxSupportDate()
+        WorkspaceState.InitializeLicense()
     End Sub
 
     ''' <summary>
@@ -1301,7 +1301,7 @@ Public Class PacketRequestBridge
     ''' Editing the debtor INN is blocked only for the Pro edition with a positive ProRetroStatus.
     ''' </summary>
     Public Function IsEnableToEditDebtorInn() As Boolean Implements IPacketRequestBridge.IsEnableToEditDebtorInn
-        If OBVEVO.Common.Common.g_IsPro AndAlso LicenseInfo2.LicenseState.ProRetroStatus > 0 Then
+        If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.AppType > 0 Then
             Return False
         Else
             Return True

@@ -263,7 +263,7 @@ Partial Public Class ProcedureSelectForm
         Return JsonConvert.SerializeObject(New FormSettings2() With {
             .RegisterFromDatamart = Settings.Instance.ARegisterFromDatamart,
             .RegisterFromElrolor = Settings.Instance.ARegisterFromElrolor,
-            .IsTrial = LicenseState.g_user.IsTrial
+            .IsTrial = Launcher.CurrentLicense.IsTrial
         })
     End Function
 
@@ -363,8 +363,8 @@ Partial Public Class ProcedureSelectForm
     Private Function IsCanAdd(managerId As Guid) As Boolean
         ' No user, or a limit of 0 or less, means no limit. Example: limit 10 with 10 debtors of
         ' that manager gives False.
-        If LicenseState.g_user IsNot Nothing AndAlso LicenseState.g_user.DebtorLimit > 0 Then 'проверяем наличие лимита
-            If DeptorBO.GetByManagerId(managerId, True).Deptor.Count >= LicenseState.g_user.DebtorLimit Then
+        If Launcher.CurrentLicense IsNot Nothing AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then 'проверяем наличие лимита
+            If DeptorBO.GetByManagerId(managerId, True).Deptor.Count >= Launcher.CurrentLicense.MaxDeptors Then
                 Return False
             End If
         End If

@@ -55,12 +55,12 @@ Partial Public Class RegisterExchangeProcedureForm
     ''' counts as active while MaxSupportDate is still in the future.
     ''' </summary>
     Public Function GetSupportIsActive() As Boolean Implements IExternalNewProcedureExchange.GetSupportIsActive
-        WorkspaceState.RefreshSupportInfo()
+        WorkspaceState.InitializeLicense()
         Return WorkspaceState.MaxSupportDate >= DateTime.Now
     End Function
 
     Public Function GetIsTrial() As Boolean Implements IExternalNewProcedureExchange.GetIsTrial
-        Return LicenseInfo2.Current.IsTrial
+        Return Launcher.CurrentLicense.IsTrial
     End Function
 
     Public Function GetManagerAcceptOffertsData() As String Implements IExternalNewProcedureExchange.GetManagerAcceptOffertsData
@@ -106,7 +106,7 @@ Partial Public Class RegisterExchangeProcedureForm
 
     Public Sub ShowActivateSupportForm() Implements IExternalNewProcedureExchange.ShowActivateSupportForm
         LicenseManager3.OpenRsitBuyPage()
-        WorkspaceState.RefreshSupportInfo()
+        WorkspaceState.InitializeLicense()
         ' The page is reloaded after the purchase page so it reads the refreshed support state.
         WebBrowser.Navigate(PathHelper.ExchangeNewProcedureHtmlPath)
         SetContextMenuItemForInputElement()

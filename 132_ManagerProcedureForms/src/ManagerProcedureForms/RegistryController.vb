@@ -102,10 +102,10 @@ Public Class RegistryController
     Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
         Select Case command
             Case "RegistryClaimSection"
-                ' A section command shows as checked when AMAState.fts holds its name.
-                Return MyBase.AMAState.fts = "RegistryClaimSection"
+                ' A section command shows as checked when AMAState.RegistryClaimSectionKey holds its name.
+                Return MyBase.AMAState.RegistryClaimSectionKey = "RegistryClaimSection"
             Case "RegistryCreditorSection"
-                Return MyBase.AMAState.fts = "RegistryCreditorSection"
+                Return MyBase.AMAState.RegistryClaimSectionKey = "RegistryCreditorSection"
             Case Else
                 Return MyBase.CheckedCommand(command)
         End Select

@@ -493,7 +493,7 @@ Public Class ReportPreviewBridge
     End Sub
 
     Public Function GetSupportIsActive() As Boolean Implements GARTARO.MassReport.Interfaces.IReportPreviewBridge.GetSupportIsActive
-        WorkspaceState.nks()
+        WorkspaceState.InitializeLicense()
         ' Only dates are compared, so support counts as active through the whole of its last day.
         Return WorkspaceState.MaxSupportDate.Date >= DateTime.Now.Date
     End Function

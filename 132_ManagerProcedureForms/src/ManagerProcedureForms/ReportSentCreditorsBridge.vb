@@ -75,7 +75,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Function GetSupportIsActive() As Boolean Implements GARTARO.MassReport.Interfaces.ReportSentCreditors.IReportSentCreditortsBridge.GetSupportIsActive
-            WorkspaceState.nks()
+            WorkspaceState.InitializeLicense()
             ' Dates are compared without time, so support stays active through its whole last day.
             ' An end date of today gives True.
             Return DateTime.Compare(WorkspaceState.MaxSupportDate.Date, DateTime.Now.Date) >= 0

@@ -179,7 +179,7 @@ Public Class TaskFrontService
     ''' </summary>
     Public Function ShowBlockingMessageIfNeeded() As Boolean
         Dim parentForm As Form = НайтиРодительскуюФорму()
-        If LicenseState.LicenseState.IsSupportExpired OrElse LicenseState.LicenseState.IsTrial Then
+        If Launcher.CurrentLicense.IsSupportExpired OrElse Launcher.CurrentLicense.IsTrial Then
             Using supportForm As New InactiveSupportForm()
                 supportForm.ShowDialog(parentForm)
             End Using

@@ -99,7 +99,7 @@ Namespace ManagerProcedureForms
         ''' inactive-support page instead.
         ''' </summary>
         Private Sub ShowRetpInUI()
-            If Not LicenseInfo2.Current.IsTrial AndAlso Not LicenseInfo2.Current.IsSupportExpired Then
+            If Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired Then
                 RedirectToRetpWebsite()
             Else
                 HandleInactiveSupport()

@@ -54,7 +54,7 @@ Public Class WindowManager
                 ActionNameController.Create(_currentFolder.View)
             Case "ContactSection", "ContactSectionByType", "ContactSectionByProcedure"
                 'Контакты
-                AuditLogger.Create(_currentFolder.View)
+                ContactController.Initialize(_currentFolder.View)
 
             Case "ActionNameSection"
                 'Регламент

@@ -71,7 +71,7 @@ Public Class Auction2ContentView
     ''' both rerun this check, so license changes apply on the next refresh.
     ''' </summary>
     Private Sub NavigateToPageByConditions()
-        If Not LicenseInfo2.Current.IsTrial AndAlso Not LicenseInfo2.Current.IsSupportExpired Then
+        If Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired Then
             NavigateToRetp()
         Else
             NavigateToInactiveSupportPage()
@@ -367,7 +367,7 @@ Public Class Auction2ContentView
     End Sub
 
     Public Function GetIsTrial() As Boolean Implements IAuctionRETPExternal.GetIsTrial
-        Return LicenseInfo2.Current.IsTrial
+        Return Launcher.CurrentLicense.IsTrial
     End Function
 
     Public Function GetInfoEmail() As String Implements IAuctionRETPExternal.GetInfoEmail

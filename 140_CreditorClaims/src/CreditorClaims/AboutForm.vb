@@ -24,13 +24,13 @@ Public Class AboutForm
 
         ' The contract and EFRSB lines are added only when the host holds a value, so either can
         ' be absent.
-        If Not String.IsNullOrEmpty(Launcher.Host.Default2) Then
-            sb.Append("Договор: " & Launcher.Host.Default2).Append(vbNewLine)
+        If Not String.IsNullOrEmpty(Launcher.Host.ContractNumber) Then
+            sb.Append("Договор: " & Launcher.Host.ContractNumber).Append(vbNewLine)
         End If
 
         ' No newline follows because this is the final line of the text.
-        If Not String.IsNullOrEmpty(Launcher.Host.EfrsbNumber) Then
-            sb.Append("ЕФРСБ: " & Launcher.Host.EfrsbNumber)
+        If Not String.IsNullOrEmpty(Launcher.Host.ElrolorNumber) Then
+            sb.Append("ЕФРСБ: " & Launcher.Host.ElrolorNumber)
         End If
 
         txtInfo.Text = sb.ToString

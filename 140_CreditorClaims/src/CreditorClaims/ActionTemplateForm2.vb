@@ -79,7 +79,7 @@ Public Class ActionTemplateForm2
 
             ' This must be set before ValidateForm below, which uses it to show pvDocs. Handlers
             ' that fired while the fields were loading saw it as False.
-            _isVista = WinVersion.GetWindowsVersion() = Windows.Vista
+            _isVista = WinVersion.GetWindowsVersion() = WindowVersion.Vista
             pvDocs.ValidMessage = "Поле не может быть пустым"
             Me.btnOk.Enabled = ValidateForm()
         Catch ex As Exception

@@ -85,9 +85,9 @@ Namespace CreditorClaims
                 ' For example, fom 10 and a count of 7 show 3 more allowed. This text is rebuilt
                 ' each time step 0 is shown.
                 Me.lblLicenseInfo.Text = _
-                    "Максимальное число предприятий - " & Launcher.Host.fom & "." & vbCrLf & _
+                    "Максимальное число предприятий - " & Launcher.Host.MaxDebtors & "." & vbCrLf & _
                     "В базу данных внесено предприятий - " & _deptorCount & "." & vbCrLf & _
-                    "Возможно создать еще новых предприятий - " & (Launcher.Host.fom - _deptorCount)
+                    "Возможно создать еще новых предприятий - " & (Launcher.Host.MaxDebtors - _deptorCount)
             End If
 
             ' The copies are taken on entering the last step. The input panel is disabled while

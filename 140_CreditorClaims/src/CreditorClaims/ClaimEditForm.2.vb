@@ -293,7 +293,7 @@ Partial Public Class ClaimEditForm
 
             ' Shown only for new, non-copy claims on Windows 7; everywhere else it stays hidden
             ' from the line above.
-            pvCreditor.Visible = WinVersion.GetWindowsVersion() = WinVersion.OSVersion.Win7
+            pvCreditor.Visible = WinVersion.GetWindowsVersion() = WinVersion.WindowVersion.Win7
 
             'Предустановка номера строки при создании
             ApplyNumberLine()

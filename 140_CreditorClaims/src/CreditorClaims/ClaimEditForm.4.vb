@@ -135,7 +135,7 @@ Partial Public Class ClaimEditForm
 
     Private Function ShouldLogChanges() As Boolean
         ' Logging happens only when the setting is on and the application runs locally.
-        If (Settings.Instance.ASaveLog AndAlso (Launcher.Host.AppType = AppTypeEnum.atLocal)) Then
+        If (Settings.Instance.ASaveLog AndAlso (Launcher.AppType = AppTypeEnum.atLocal)) Then
             Return True
         Else
             Return False

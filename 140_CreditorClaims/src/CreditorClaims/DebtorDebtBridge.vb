@@ -326,7 +326,7 @@ Namespace CreditorClaims
                 Return authHelper.TryAuthByPassword(client, WorkspaceState.CurrentManagerId)
             Else
                 Dim licenseId As String = LicenseManager2.CurrentLicense.license_id
-                Dim licenseKey As String = Launcher.Host.D
+                Dim licenseKey As String = Launcher.Host.ContractNumber
                 Return authHelper.TryAuthByTokenWithManagerData(client, WorkspaceState.CurrentManagerId, licenseId, licenseKey)
             End If
         End Function

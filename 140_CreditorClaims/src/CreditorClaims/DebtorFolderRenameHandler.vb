@@ -44,7 +44,7 @@ Namespace CreditorClaims
 
                 row.name = name
                 ' Writes the restored values to storage straight away.
-                DeptorBO.Update(deptorData, DeptorBO.NeedUseNewMethod(Launcher.GenerationMode.Default2))
+                DeptorBO.Update(deptorData, DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
 
             Catch ex As Exception
                 logger.Error("Произошла ошибка при переименовании должника обратно из-за ошибки переименования папок.", ex)

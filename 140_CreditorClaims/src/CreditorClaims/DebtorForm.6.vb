@@ -329,7 +329,7 @@ Partial Public Class DebtorForm
                     Else
                         r.Setpersonal_documentsNull()
                     End If
-                    DeptorBO.Update(_debtorDataSet, DeptorBO.NeedUseNewMethod(Launcher.GenerationMode.Default2))
+                    DeptorBO.Update(_debtorDataSet, DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
                     ' Spouse contacts are refreshed only after the debtor update succeeds, and
                     ' only when editing a private person.
                     If _flagSecond Then

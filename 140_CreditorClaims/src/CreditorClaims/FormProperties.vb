@@ -21,7 +21,7 @@ Partial Public Class FormProperties
 
         ' The log option is editable only for admins when Host.Mode is 0. A disabled box still
         ' loads and saves its stored value.
-        If Launcher.Host.Mode = 0 Then
+        If Launcher.AppType = 0 Then
             Me.cbSaveLog.Enabled = WorkspaceState.IsAdmin
         Else
             Me.cbSaveLog.Enabled = False

@@ -192,7 +192,7 @@ Partial Public Class ItemEditForm
 
             Dim authHelper = New Interop.Datamart.DatamartAuthHelper(DB.g_Connection)
             Dim licenseId As String = LicenseManager2.CurrentLicense.license_id
-            Dim hostId As String = Launcher.GenerationMode.Default2
+            Dim hostId As String = Launcher.Host.ContractNumber
             If Not authHelper.TryAuthBySettings(serviceClient, WorkspaceState.CurrentManagerId, licenseId, hostId, g_IsEnterprise) Then
                 Return Nothing
             End If

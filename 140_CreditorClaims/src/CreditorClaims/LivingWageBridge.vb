@@ -47,7 +47,7 @@ Namespace CreditorClaims
         Public ReadOnly Property IsUseNewUpdateMethod As Boolean Implements GARTARO.Data.CS.LivingWage.Model.ILivingWageBridge.IsUseNewUpdateMethod
             Get
 
-                Return OBVEVO.Data.BO.DeptorBO.NeedUseNewMethod(Launcher.GenerationMode.Default2)
+                Return OBVEVO.Data.BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber)
 
             End Get
         End Property

@@ -220,12 +220,12 @@ Public Class LivingWageDocumentService
 		Dim licenseEndDate = LicenseDB.GetLicenseEndDate()
 		' The licence counts as valid while either the tech-support end date or the licence end
 		' date has not yet passed.
-		Dim isAuthLicense = WorkspaceState.g_TechSupportEndDate >= Date.Now Or licenseEndDate >= Date.Now
+		Dim isAuthLicense = WorkspaceState.MaxSupportDate >= Date.Now Or licenseEndDate >= Date.Now
 		If (Not isAuthLicense AndAlso Not livingWageAlertShown) Then
 			livingWageAlertShown = True
 			Alert.Info(AMABaseController.Instance.View, $"Для автоматического расчета сумм выплат,{Environment.NewLine}приобретите услугу тех. поддержки.")
 		End If
-		Dim livingWageInfo As OBVEVO.CaseBook.LivingWage.LivingWageInfo = New OBVEVO.CaseBook.LivingWage.LivingWageInfo(WorkspaceState.CurrentManagerId, LicenseManager2.CurrentLicense.license_id, LicenseManager2.DefaultContractNumber, WorkspaceState.g_ProductEdition, isAuthLicense)
+		Dim livingWageInfo As OBVEVO.CaseBook.LivingWage.LivingWageInfo = New OBVEVO.CaseBook.LivingWage.LivingWageInfo(WorkspaceState.CurrentManagerId, LicenseManager2.CurrentLicense.license_id, LicenseManager2.DefaultContractNumber, WorkspaceState.ProductEdition, isAuthLicense)
 		Dim dicByRegion As IDictionary(Of String, SubLevelBase) = livingWageInfo.GetLivingWageByRegions()
 		' A missing dictionary is still returned to the caller. The alert is shown only when the
 		' last request was not authorised.

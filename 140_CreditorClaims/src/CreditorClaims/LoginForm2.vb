@@ -26,10 +26,10 @@ Namespace CreditorClaims
                     ' A process counts when its Name contains AsseblyName. This copy is one of
                     ' them, and processes in every session on the terminal server are counted too.
                     Dim count As Integer = New ManagementObjectSearcher("SELECT * FROM Win32_Process").[Get]().Cast(Of ManagementObject)().Count(Function(obj) obj("Name") IsNot Nothing AndAlso obj("Name").ToString().Contains(AsseblyName))
-                    ' IsOnTerminal is the allowed number of copies. With 3, three running copies
+                    ' TerminalCount is the allowed number of copies. With 3, three running copies
                     ' pass and a fourth fails. With 0, any running copy fails, which is the case
                     ' singled out in Accept.
-                    Return count <= t.IsOnTerminal
+                    Return count <= t.TerminalCount
                 End If
             End Get
         End Property
@@ -114,8 +114,8 @@ Namespace CreditorClaims
                 Dim currentScreen As Screen = Screen.FromHandle(Handle)
                 ' Both flags follow the width of the current screen. At 800 or less both are set,
                 ' at 1024 only IsDatabaseChecked is set, and at 1920 neither is.
-                Launcher.IsConfigReady = currentScreen.Bounds.Width <= 800
-                Launcher.IsDatabaseChecked = currentScreen.Bounds.Width <= 1280
+                Launcher.IsSmallScreen = currentScreen.Bounds.Width <= 800
+                Launcher.IsMediumScreen = currentScreen.Bounds.Width <= 1280
 
                 OBVEVO.Data.DB.GetStatusDB()
                 If OBVEVO.Data.DB.CheckDatabase() = False Then
@@ -497,7 +497,7 @@ Namespace CreditorClaims
                 ' This needs Launcher.Host, so it must come after the licence is chosen above.
                 ' Failing it ends the whole application rather than returning to the login window.
                 If Not IsCanWorkOnTerminal(Launcher.Host) Then
-                    If Launcher.Host.IsOnTerminal = 0 Then
+                    If Launcher.Host.TerminalCount = 0 Then
                         OBVEVO.Common.Alert.Warning(Nothing, "Условия регистрации при работе LORDATEC на терминальных серверах изменились, для получения нового ключа обратитесь в службу технической поддержки." & Environment.NewLine & "Приложение будет закрыто.")
                     Else
                         OBVEVO.Common.Alert.Warning(Nothing, "Количество запущенных копий LORDATEC превысило допустимое лицензией значение." & Environment.NewLine & "Приложение будет закрыто.")

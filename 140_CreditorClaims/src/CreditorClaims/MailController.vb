@@ -127,18 +127,18 @@ Public Class MailController
 
         Select Case actionId
             Case "MailInSection"
-                ' A section button is checked when AMAState.fqp equals its id.
-                Return AMAState.fqp = "MailInSection"
+                ' A section button is checked when AMAState.MailOutSectionKey equals its id.
+                Return AMAState.MailOutSectionKey = "MailInSection"
             Case "MailOutSection"
-                Return AMAState.fqp = "MailOutSection"
+                Return AMAState.MailOutSectionKey = "MailOutSection"
             Case "MailRegistrySection"
-                Return AMAState.fqp = "MailRegistrySection"
+                Return AMAState.MailOutSectionKey = "MailRegistrySection"
             Case "MailAgreementSection"
-                Return AMAState.fqp = "MailAgreementSection"
+                Return AMAState.MailOutSectionKey = "MailAgreementSection"
             Case "MailOrderSection"
-                Return AMAState.fqp = "MailOrderSection"
+                Return AMAState.MailOutSectionKey = "MailOrderSection"
             Case "MailOtherSection"
-                Return AMAState.fqp = "MailOtherSection"
+                Return AMAState.MailOutSectionKey = "MailOtherSection"
             Case Else
                 Return MyBase.CheckedCommand(actionId)
         End Select

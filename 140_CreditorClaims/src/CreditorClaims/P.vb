@@ -61,9 +61,9 @@ Namespace CreditorClaims
             ' The company limit applies only when a host is present and reports a positive
             ' CountCompany; zero means no count is checked. The check is strict, so with a limit
             ' of 5 a new company is allowed while 4 exist.
-            If Launcher.Host IsNot Nothing AndAlso Launcher.Host.CountCompany > 0 Then
+            If Launcher.Host IsNot Nothing AndAlso Launcher.Host.MaxDebtors > 0 Then
                 Dim dsDeptor2 As DeptorDS = DeptorBO.GetByManagerId(WorkspaceState.CurrentManagerId, True)
-                If dsDeptor2.Deptor.Count < Launcher.Host.CountCompany Then
+                If dsDeptor2.Deptor.Count < Launcher.Host.MaxDebtors Then
                     Dim df As AddDeptorForm = New AddDeptorForm(WorkspaceState.CurrentManagerId, dsDeptor2.Deptor.Count)
                     If Not df.ShowDialog() = Windows.Forms.DialogResult.OK Then Return Nothing
                     Return New DebtorForm(WorkspaceState.CurrentManagerId, df._createdDeptorId, Field_deptor_id)
@@ -83,9 +83,9 @@ Namespace CreditorClaims
 
             ' Same limit as in CreateDialogNewObject. Without a positive limit, the record is
             ' created with no count check.
-            If Launcher.Host IsNot Nothing AndAlso Launcher.Host.CountCompany > 0 Then
+            If Launcher.Host IsNot Nothing AndAlso Launcher.Host.MaxDebtors > 0 Then
 
-                If dsDeptor.Deptor.Count < Launcher.Host.CountCompany Then
+                If dsDeptor.Deptor.Count < Launcher.Host.MaxDebtors Then
 
                     Return CreatingRecordWithAnalytics(ContactFromAnalytics, dsDeptor, EfrsbSetting, trollerRecordCreation)
                 Else

@@ -125,14 +125,14 @@ Public Class MoveClaimForm2
         Dim leadLogsCtrl As New OBVEVO.Data.LogsController
         Dim message As String = "Изменена запись Требование по " & _CreditorClaimRowBuilding._building_name
         Dim extMessage As String = String.Format("Требование кредитора {0} исключено из РЖП, дата исключения: {1}", _CreditorClaimRowBuilding._name, _date.ToShortDateString)
-        leadLogsCtrl.AddLogsToRow(_CreditorClaimRowBuilding, message, extMessage, WorkspaceState.CurrentSession.Id, _UserId, False, False)
+        leadLogsCtrl.AddLogsToRow(_CreditorClaimRowBuilding, message, extMessage, WorkspaceState.CurrentUser.Id, _UserId, False, False)
 
         message = "Создана запись Требование "
         message += StringUtils.CreditorQueueName2(queue.QueueCode, queue.Variant, True, Declension.Padezh.Roditelny)
         ' The amount is the formatted building_sum shown on the form, not a value read from the
         ' new row.
         extMessage = String.Format("Требование кредитора {0}, дата включения: {1}, размер: {2}", _CreditorClaimRowBuilding._name, _date.ToShortDateString, txtClaimSum.Text)
-        leadLogsCtrl.AddLogsToRow(_CreditorClaimRowRegistry, message, extMessage, WorkspaceState.CurrentSession.Id, _UserId, False, False)
+        leadLogsCtrl.AddLogsToRow(_CreditorClaimRowRegistry, message, extMessage, WorkspaceState.CurrentUser.Id, _UserId, False, False)
 
         leadLogsCtrl.SaveLogsToDB(Nothing)
     End Sub

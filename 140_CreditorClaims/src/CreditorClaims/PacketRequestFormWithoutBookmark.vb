@@ -1336,7 +1336,7 @@ Partial Public Class PacketRequestForm
             GARTARO.Data.CS.Debtor.DebtorPropsUtils.FillByDebtorInfo(deptor, objDebtorForm)
 
             ' Обновляем данные
-            OBVEVO.Data.BO.DeptorBO.Update(deptorDS, OBVEVO.Data.BO.DeptorBO.NeedUseNewMethod(Launcher.GenerationMode.Default2))
+            OBVEVO.Data.BO.DeptorBO.Update(deptorDS, OBVEVO.Data.BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
 
             ' Composed as "last first middle" and trimmed, so an empty middle name gives "A B"
             ' rather than "A B ". The old value is deptor.name, so any difference between that
@@ -2030,7 +2030,7 @@ Partial Public Class PacketRequestForm
     ''' The same licence condition as in ManagerProcedureForms.PacketRequestForm.
     ''' </summary>
     Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPacketRequest.IsEnableToEditDebtorInn
-        Return Not (OBVEVO.Common.Common.g_IsPro AndAlso LicenseInfo2.State.NeedCheck > 0)
+        Return Not (OBVEVO.Common.Common.g_IsPro AndAlso Launcher.AppType > 0)
     End Function
 
     Public Function GetKO(queryText As String) As String Implements IExternalPacketRequest.GetKO

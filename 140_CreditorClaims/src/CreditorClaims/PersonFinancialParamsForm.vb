@@ -282,11 +282,11 @@ Public Class PersonFinancialParamsForm
             ' pair.
             UeDBRow.is_employable = False
             UeDBRow.is_pensioner = True
-            BO.DeptorBO.Update(UeDBDS, BO.DeptorBO.NeedUseNewMethod(Launcher.GenerationMode.Default2))
+            BO.DeptorBO.Update(UeDBDS, BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
         ElseIf dict("workerCategory") = 2 AndAlso Not UeDBRow.is_employable Then
             UeDBRow.is_employable = True
             UeDBRow.is_pensioner = False
-            BO.DeptorBO.Update(UeDBDS, BO.DeptorBO.NeedUseNewMethod(Launcher.GenerationMode.Default2))
+            BO.DeptorBO.Update(UeDBDS, BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
         End If
 
         Dim baseController = CType(AMABaseController.Instance, MainController)

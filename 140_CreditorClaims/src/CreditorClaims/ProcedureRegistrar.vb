@@ -427,7 +427,7 @@ Public Class ProcedureRegistrar
         transferSettings.AutomationEfrsbMessageInMeetingProps = False
         transferSettings.AutomationEfrsbMessageInManagerProcedureProps = False
         transferSettings.AutomationEfrsbMessageInMeetingProps = False
-        transferSettings.ContractNumber = Launcher.Host.Default2
+        transferSettings.ContractNumber = Launcher.Host.ContractNumber
         ' An empty token is sent when no license is loaded.
         transferSettings.Token = If(LicenseManager2.CurrentLicense IsNot Nothing, LicenseManager2.CurrentLicense.license_id, "")
 
@@ -498,7 +498,7 @@ Public Class ProcedureRegistrar
             For Each row As DeptorDS.DeptorRow In dat.Deptor
                 row.SetModified()
             Next
-            DeptorBO.Update(dat, DeptorBO.NeedUseNewMethod(Launcher.Host.Default2))
+            DeptorBO.Update(dat, DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
         End If
 
         Dim notifier As New ModuleNotifier()

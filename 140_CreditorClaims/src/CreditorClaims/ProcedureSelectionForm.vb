@@ -202,11 +202,11 @@ Namespace CreditorClaims
 
         Private Function CanAddStore(managerId As Guid) As Boolean
             'Проверка на максимальнное число предприятий для триального приложения для нового предприятия
-            If (Launcher.Host IsNot Nothing AndAlso Launcher.Host.MaxStores > 0) Then
+            If (Launcher.Host IsNot Nothing AndAlso Launcher.Host.MaxDebtors > 0) Then
                 Dim dsDeptor = BO.DeptorBO.GetByManagerId(managerId, True)
                 ' The limit counts as reached when the manager's debtor count is at or above
                 ' MaxStores. For example, with MaxStores 3 and 3 debtors, adding is refused.
-                If (dsDeptor.Deptor.Count >= Launcher.Host.MaxStores) Then
+                If (dsDeptor.Deptor.Count >= Launcher.Host.MaxDebtors) Then
                     Return False
                 Else
                     Return True

@@ -608,6 +608,8 @@ Namespace CreditorClaims
         End Property
 
         Public IsInitialized As Boolean = True
+        Public ManagerDataIncomplete As Boolean = False
+        Public MasterDbAccessChanged As Boolean = False
 
 #Region "Edition"
 

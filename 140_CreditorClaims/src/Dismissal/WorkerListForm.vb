@@ -666,7 +666,7 @@ Public Class WorkerListForm
         ' btnOk has DialogResult.OK, so the form closes once this handler returns. The button is
         ' enabled only while ValidateDate passes. m_deptorDs must hold at least one Deptor row.
         DBCommon.SetDbValue(m_deptorDs.Deptor(0), "date_dismissal_workers", CStr(txtDismissalDate.ValidateText()), DBCommon.DBTypeEnum.Date)
-        DeptorBO.Update(m_deptorDs, DeptorBO.NeedUseNewMethod(Launcher.GenerationMode.Default2))
+        DeptorBO.Update(m_deptorDs, DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
         DismissalDateText = CStr(txtDismissalDate.ValidateText())
         SaveManagerGroups()
     End Sub

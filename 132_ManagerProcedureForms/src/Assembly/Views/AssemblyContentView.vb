@@ -1051,14 +1051,14 @@ Namespace Assembly.Views
         End Function
 
         Public Function GetSupportIsActive() As Boolean Implements IAssembly.GetSupportIsActive
-            Global.CreditorClaims.WorkspaceState.nks()
+            Global.CreditorClaims.WorkspaceState.InitializeLicense()
             ' Only dates are compared, so support counts as active through the whole of its last
             ' day.
             Return Global.CreditorClaims.WorkspaceState.MaxSupportDate.Date >= Date.Now.Date
         End Function
 
         Public Function GetIsLite() As Boolean Implements IAssembly.GetIsLite
-            Global.CreditorClaims.WorkspaceState.nks()
+            Global.CreditorClaims.WorkspaceState.InitializeLicense()
             Return Common.g_IsLite
         End Function
 

@@ -87,7 +87,7 @@ Namespace App.Balance
         End Sub
 
         Private Sub FinanalizForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-            If Launcher.IsConfigReady Then
+            If Launcher.IsSmallScreen Then
                 Height = 560
             End If
 

@@ -66,7 +66,7 @@ Public Class RequestBankForm
         MinimumSize = New System.Drawing.Size(1200, 630)
         ClientSize = New System.Drawing.Size(1320, 800)
         ' The smaller 1260x630 size still meets the 1200x630 minimum.
-        If CreditorClaims.Launcher.IsDatabaseChecked Then
+        If CreditorClaims.Launcher.IsMediumScreen Then
             ClientSize = New System.Drawing.Size(1260, 630)
         End If
         MinimizeBox = False

@@ -1,0 +1,68 @@
+Imports System.Windows.Forms.Integration
+Imports OBVEVO.Common
+Imports OBVEVO.Data
+
+Namespace CreditorClaims
+
+    ''' <summary>How the program runs; audit logging and the action log need atLocal.</summary>
+    Public Enum AppTypeEnum
+        atLocal = 0
+    End Enum
+
+    ''' <summary>
+    ''' What the login form found at start: the licence of the manager who logged in (Host in this
+    ''' part's LicenseInfo, CurrentLicense in ManagerProcedureForms' copy; setting one sets both),
+    ''' how the program runs and the screen size; and the steps the admin form takes on its way
+    ''' back to the login form.
+    ''' </summary>
+    Public Class Launcher
+
+        Private Shared _host As LicenseInfo
+        Private Shared _currentLicense As ManagerProcedureForms.LicenseInfo
+
+        Friend Shared AppType As AppTypeEnum = AppTypeEnum.atLocal
+        Friend Shared IsSmallScreen As Boolean
+        Friend Shared IsMediumScreen As Boolean
+
+        Friend Shared Property Host As LicenseInfo
+            Get
+                Return _host
+            End Get
+            Set(value As LicenseInfo)
+                _host = value
+                _currentLicense = If(value Is Nothing, Nothing, New ManagerProcedureForms.LicenseInfo(value.LastName, value.MiddleName, value.FirstName,
+                    value.DisplayName, value.KeyDate, value.IsRegistered, value.MaxDebtors, value.SupportDate, value.TerminalCount, value.ElrolorNumber, value.ContractNumber))
+            End Set
+        End Property
+
+        Friend Shared Property CurrentLicense As ManagerProcedureForms.LicenseInfo
+            Get
+                Return _currentLicense
+            End Get
+            Set(value As ManagerProcedureForms.LicenseInfo)
+                _currentLicense = value
+                _host = If(value Is Nothing, Nothing, New LicenseInfo(value.LastName, value.MiddleName, value.FirstName,
+                    value.RegistrarName, value.KeyDate, value.IsKeyValid, value.MaxDeptors, value.SupportKeyDate, value.TerminalCount, value.ElrolorNumber, value.ContractNumber))
+            End Set
+        End Property
+
+        ''' <summary>Opens the database the settings name; False (with a warning) when it cannot be used.</summary>
+        Friend Shared Function PrepareDatabase() As Boolean
+            Dim status As DB.StatusDB = WorkspaceState.GetStatusDB(True)
+            If status = DB.StatusDB.Ok OrElse status = DB.StatusDB.UpdateNeeded Then Return True
+            Alert.Warning(GAppContext.Instance.MainForm, String.Format("Не удалось открыть базу данных '{0}'", IO.Path.GetFileName(Settings.Instance.ADBPath)))
+            Return False
+        End Function
+
+        ''' <summary>Reloads the user names of the open login window.</summary>
+        Friend Shared Sub LoadUserNames()
+            For Each openForm As Form In Application.OpenForms
+                For Each elementHost As ElementHost In openForm.Controls.OfType(Of ElementHost)()
+                    Dim loginUI As OBVEVO.UI.FormLoginUI = TryCast(elementHost.Child, OBVEVO.UI.FormLoginUI)
+                    If loginUI IsNot Nothing Then loginUI.LoadData()
+                Next
+            Next
+        End Sub
+
+    End Class
+End Namespace
