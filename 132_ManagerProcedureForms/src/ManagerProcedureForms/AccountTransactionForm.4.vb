@@ -245,7 +245,7 @@ Partial Public Class AccountTransactionForm
 						cmbCurClaimsQueue.Items.AddRange({FirstQueueLongLabel, SecondQueueLabel, ThirdQueueLabel, FourthQueueLabel, FifthQueueLabel, "выбрать очередь", "не добавлять"})
 					End If
 
-					cbOpenFormDialogCreateClaimCur.Checked = UserBO.GetById(AppSession.CurrentEmployer.Id).User(0).open_create_form_claim_cur
+					cbOpenFormDialogCreateClaimCur.Checked = UserBO.GetById(WorkspaceState.CurrentUser.Id).User(0).open_create_form_claim_cur
 
 					' Both branches pick the same index. Linking to the procedure only locks the
 					' queue choice and the create-claim option.

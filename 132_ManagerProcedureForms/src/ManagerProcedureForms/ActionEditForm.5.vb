@@ -669,7 +669,7 @@ Namespace ManagerProcedureForms
                             _procedureId,
                             _actionId,
                             drActionStatus,
-                            AppSession.CurrentEmployer,
+                            WorkspaceState.CurrentUser,
                             Nothing)
                     End If
                 End If

@@ -389,7 +389,7 @@ Namespace ManagerProcedureForms
             ' The permission check runs only under g_IsProPlus; otherwise the operation is always
             ' allowed.
             If g_IsProPlus Then
-                operationAvailable = PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, _projectGroup, CommonEmployer.Delete)
+                operationAvailable = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Delete)
             End If
             If Not operationAvailable Then
                 Alert.Warning(Me, PermissionChecker.NotEnoughAccessLevel())
@@ -421,7 +421,7 @@ Namespace ManagerProcedureForms
 
             Dim operationAvailable As Boolean = True
             If g_IsProPlus Then
-                operationAvailable = PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, _projectGroup, CommonEmployer.Update)
+                operationAvailable = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Update)
             End If
             If Not operationAvailable Then
                 Alert.Warning(Me, PermissionChecker.NotEnoughAccessLevel())
@@ -446,7 +446,7 @@ Namespace ManagerProcedureForms
         Private Sub CopyArchiveDocument()
             Dim operationAvailable As Boolean = True
             If g_IsProPlus Then
-                operationAvailable = PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, _projectGroup, CommonEmployer.Create)
+                operationAvailable = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Create)
             End If
             If Not operationAvailable Then
                 Alert.Warning(Me, PermissionChecker.NotEnoughAccessLevel())

@@ -278,9 +278,9 @@ Namespace ManagerProcedureForms
                     Case "ServiceExportProcedure"
                         Me.ExportProcedureReport()
                     Case "ServiceExportReportXML"
-                        Me.StartBackgroundWork()
+                        Me.ExportReportToXml()
                     Case "ServiceExportReportXMLN"
-                        Me.RunExportAsync()
+                        Me.ExportReportToXml()
                     Case "ServiceImportAssets"
                         Me.ImportInventoryFile()
                     Case "ServiceImportCreditorExcel"
@@ -554,7 +554,7 @@ Namespace ManagerProcedureForms
                 ' The preference is cleared before the panel collapses. It stays False even if the
                 ' collapse call throws.
                 Settings.Instance.AShowManagerTaskPanel = False
-                Me.AMAState.MainForm.CollapseTasksListPanel()
+                Me.AMAState.MainForm.CollapseManagerTaskList()
             End If
         End Sub
     End Class

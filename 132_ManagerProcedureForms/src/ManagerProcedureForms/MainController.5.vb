@@ -389,7 +389,7 @@ Partial Public Class MainController
         ' RefreshMasterDbAccess may have set the change flag. It is cleared here so a deliberate
         ' switch of database is not reported as a lost or regained connection.
         AMAState.MasterDbAccessChanged = False
-        AMAState.MainForm.RefreshStatus()
+        AMAState.MainForm.RefreshToolbar()
     End Sub
 
     Public Function RefreshMasterDbAccess() As Boolean
@@ -494,7 +494,7 @@ Partial Public Class MainController
         If newWindow.ShowDialog(AMAState.MainForm) = DialogResult.OK Then
             ' The refresh happens only when the settings were accepted.
             DoCommand("Refresh")
-            AMAState.MainForm.RefreshWorkspace()
+            AMAState.MainForm.RefreshContent()
         End If
     End Sub
 

@@ -156,7 +156,7 @@ Partial Public Class MainController
             Dim dsDeptorRow As DeptorDS.DeptorRow = ds.Deptor(0)
             ' The license id stays Nothing when no license is loaded, and the form receives it as
             ' is.
-            Dim strLicenseId As String = If(LicenseManager2.License IsNot Nothing, LicenseManager2.License.license_id, Nothing)
+            Dim strLicenseId As String = If(LicenseManager2.CurrentLicense IsNot Nothing, LicenseManager2.CurrentLicense.license_id, Nothing)
             ' Relevance is False for a trial license or for expired support.
             Dim bolIsLicenseRelevant As Boolean = (Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired)
 

@@ -104,7 +104,7 @@ Partial Public Class MainController
                 mainDBImport.StartImport(fileName, typeKM, selectItemAssistantGroup)
 
                 ' The progress form appears only when the import has not already reached Success.
-                If Not mainDBImport.ProcArgs.State = State.Success Then
+                If Not mainDBImport.ProcArgs.State = State.EndProcess Then
                     Dim formProgress = New FormProgress("Импорт данных инвентаризации.", mainDBImport)
                     formProgress.ShowDialog()
                     formProgress.Dispose()
@@ -131,7 +131,7 @@ Partial Public Class MainController
         ' A read-only procedure stops the import. The warning state shows a notice and still
         ' allows the import.
         If procedureState = ValidationState.ReadOnlyState Then
-            FormProcedureReadonlyMessage.Show(AMAState.MainForm)
+            Call New ProcedureReadOnlyDialog().Show(AMAState.MainForm)
             Return
         ElseIf procedureState = ValidationState.WarningState Then
             Alert.Warning(AMAState.MainForm, Settings.Instance.ProcedureWarningOnlyMessage)
@@ -350,7 +350,7 @@ Partial Public Class MainController
                 ' newest first, and the newest is skipped. With 5.3, 5.2 and 5.1 left, 5.2 is
                 ' used. First throws when fewer than two releases remain after filtering.
                 _previewVersionRelease = (From rel In Global.CreditorClaims.WorkspaceState.GetVersionReleases()
-                     Where rel.APPVersion.Version <> g_CurrentDBApplication?.Version
+                     Where rel.APPVersion.Version <> WorkspaceState.APPVersion?.Version
                      Order By rel.APPVersion.Version Descending, rel.DBVersion.Version Descending
                      Skip 1
                      ).First
@@ -390,7 +390,7 @@ Partial Public Class MainController
         If Not Launcher.CurrentLicense.IsTrial Then
             Alert.Info(AMAState.MainForm, "Внимание! Обновление нормативной базы прекращено в сентябре 2024 года.")
             Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
-            HelpSystem.ShowDocBase(1001)
+            HelpSystem.ShowHelp(1001)
 
         Else
             Dim formNormativeBase = New InactiveSupportForm
@@ -436,7 +436,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowRegistryForm()
-        UpdateManager.b().StartUpdater(UpdateManager.b().UpdateFilePath, AMAState.MainForm)
+        UpdateManager.GetInstance().StartUpdater(UpdateManager.GetInstance().UpdateFilePath, AMAState.MainForm)
     End Sub
 
     Public Sub ShowReportSettings()
@@ -455,7 +455,7 @@ Partial Public Class MainController
     Public Sub ShowNormativeBaseOrHelp()
         If Not Launcher.CurrentLicense.IsTrial Then
             Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
-            HelpSystem.ShowDocBase(HelpNavigator.TableOfContents)
+            HelpSystem.ShowHelp(HelpNavigator.TableOfContents)
 
         Else
             Dim formNormativeBase = New InactiveSupportForm

@@ -101,7 +101,7 @@ Partial Public Class MainController
         ' A different root section or the first load marks this as an entry into the section. The
         ' flag is True only while the remembered subsection command below runs, and is cleared
         ' right after it.
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "ActionSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "ActionSection" Or AMAState.IsFirstLoading Then
             AMAState.IsActionSectionEnter = True
         End If
         AMAState.CurrentSection = "ActionSection"
@@ -131,7 +131,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowContactSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "ContactSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "ContactSection" Or AMAState.IsFirstLoading Then
             AMAState.IsContactSectionEnter = True
         End If
         AMAState.CurrentSection = "ContactSection"
@@ -157,7 +157,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowAssemblySection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "AssemblySection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "AssemblySection" Or AMAState.IsFirstLoading Then
             AMAState.IsAssemblySectionEnter = True
         End If
         AMAState.CurrentSection = "AssemblySection"
@@ -279,7 +279,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowRegistrySection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "RegistrySection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "RegistrySection" Or AMAState.IsFirstLoading Then
             AMAState.IsRegistrySectionEnter = True
         End If
         AMAState.CurrentSection = "RegistrySection"
@@ -305,7 +305,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowRegistryCurSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "RegistryCurSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "RegistryCurSection" Or AMAState.IsFirstLoading Then
             AMAState.IsRegistryCurSectionEnter = True
         End If
         AMAState.CurrentSection = "RegistryCurSection"
@@ -336,7 +336,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowRegistryBuildingsSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "RegistryBuildingsSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "RegistryBuildingsSection" Or AMAState.IsFirstLoading Then
             AMAState.IsRegistryBuildingsSectionEnter = True
         End If
         AMAState.CurrentSection = "RegistryBuildingsSection"
@@ -370,7 +370,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowMailSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "MailSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "MailSection" Or AMAState.IsFirstLoading Then
             AMAState.IsMailSectionEnter = True
         End If
         AMAState.CurrentSection = "MailSection"
@@ -428,7 +428,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowMassaSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "MassaSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "MassaSection" Or AMAState.IsFirstLoading Then
             AMAState.IsMassaSectionEnter = True
         End If
         AMAState.CurrentSection = "MassaSection"
@@ -479,7 +479,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowAccountingSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "AccountingSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "AccountingSection" Or AMAState.IsFirstLoading Then
             AMAState.IsAccountingSectionEnter = True
         End If
         AMAState.CurrentSection = "AccountingSection"
@@ -489,7 +489,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowCashOperationsSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "CashOperationsSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "CashOperationsSection" Or AMAState.IsFirstLoading Then
             AMAState.IsCashOperationsSectionEnter = True
         End If
         AMAState.CurrentSection = "CashOperationsSection"
@@ -537,7 +537,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowAnalyticsSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "AnalyticsSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "AnalyticsSection" Or AMAState.IsFirstLoading Then
             AMAState.IsAnalyticsSectionEnter = True
         End If
 

@@ -32,6 +32,10 @@ Namespace CreditorClaims
         ''' <summary>The WPF toolbar: manager photo, procedure selector, report menu, messages, main menu.</summary>
         Public ReadOnly ManagerPanel As MainToolbar
 
+        ''' <summary>The manager's tasks that the task list and the task page show and change.</summary>
+        Public ReadOnly ManagerTaskController As New TaskFrontService()
+        Private _taskPropsHost As ElementHost
+
         Public Sub New(ByVal args As String())
             _args = args
             Text = "AM Assistant"
@@ -159,6 +163,29 @@ Namespace CreditorClaims
 
         Public Sub ExpandTasksListPanel()
             _taskList.Expand()
+        End Sub
+
+        ''' <summary>Shows the page of one task (its JSON and the EFRSB message text) over the content.</summary>
+        Public Sub OpenTaskProps(ByVal taskJson As String, ByVal message As String, ByVal managerProcedureId As Guid)
+            CloseTaskPropsPanel()
+            Dim panel As New ManagerProcedureForms.TaskPropsPanel(managerProcedureId)
+            panel.SetBrowserCredentials(taskJson, message)
+            _taskPropsHost = New ElementHost() With {.Dock = DockStyle.Fill, .Child = panel}
+            pnlRightBottom.Controls.Add(_taskPropsHost)
+            _taskPropsHost.BringToFront()
+        End Sub
+
+        Public Sub CloseTaskPropsPanel()
+            If _taskPropsHost Is Nothing Then Return
+            pnlRightBottom.Controls.Remove(_taskPropsHost)
+            _taskPropsHost.Dispose()
+            _taskPropsHost = Nothing
+        End Sub
+
+        ''' <summary>After a task (the one named, or any) changed: the task page closes and the list is read again.</summary>
+        Public Sub RefreshCourtContent(ByVal taskId As String)
+            CloseTaskPropsPanel()
+            _taskList.LoadTaskListView()
         End Sub
     End Class
 End Namespace

@@ -51,11 +51,11 @@ Namespace ManagerProcedureForms
         End Sub
 
         Public Function GetManagerTasks() As String Implements IManagerTaskListExternal.GetManagerTasks
-            Return AMAState.MainForm.ManagerTaskController.GetManagerTasksString()
+            Return AMAState.MainForm.ManagerTaskController.GetTaskFrontJson()
         End Function
 
         Public Function GetProceduresList() As String Implements IManagerTaskListExternal.GetProceduresList
-            Return AMAState.MainForm.ManagerTaskController.GetProceduresListString()
+            Return AMAState.MainForm.ManagerTaskController.GetProceduresJson()
         End Function
 
         Public Sub CloseTaskPropsPanel() Implements IManagerTaskListExternal.CloseTaskPropsPanel
@@ -74,7 +74,7 @@ Namespace ManagerProcedureForms
 
                 ' The JSON must be an object with a "ЗадачаID" key; a missing key throws into the
                 ' outer handler.
-                Dim tasks As IЗадача = AMAState.MainForm.ManagerTaskController.GetTaskById(jsonDict("ЗадачаID"))
+                Dim tasks As IЗадача = AMAState.MainForm.ManagerTaskController.FindTaskById(jsonDict("ЗадачаID"))
                 Dim message As String = String.Empty
                 If Boolean.Parse(fillMessage) = True Then
                     ' Each (0) assumes the row exists; an empty result throws and the task window
@@ -164,7 +164,7 @@ Namespace ManagerProcedureForms
 
         Public Sub CloseTaskListPanel() Implements IManagerTaskListExternal.CloseTaskListPanel
             Try
-                AMAState.MainForm.CloseTaskListPanel()
+                AMAState.MainForm.HideManagerTaskPanel()
                 Settings.Instance.AShowManagerTaskPanel = False
 
                 ' The replacement gets the same settings as in the constructor, so it also exposes
@@ -182,7 +182,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Public Sub ShowFullTaskListPanel() Implements IManagerTaskListExternal.ShowFullTaskListPanel
-            AMAState.MainForm.ShowFullTaskListPanel()
+            AMAState.MainForm.ExpandTasksListPanel()
         End Sub
 
         Public Sub OpenFedresursMessageLink(ByVal messageId As String) Implements IManagerTaskListExternal.OpenFedresursMessageLink

@@ -742,7 +742,7 @@ Namespace ManagerProcedureForms
                 _logger.ErrorFormat("Ошибка при отправке статистики на Google: {0}", exc)
             End Try
 
-            AMAState.MainForm.ManagerTaskController.CompleteTask(taskId, comment, CreditorClaims.WorkspaceState.CurrentUser.Id)
+            AMAState.MainForm.ManagerTaskController.MarkTaskDone(taskId, comment, CreditorClaims.WorkspaceState.CurrentUser.Id)
 
             ' The content is refreshed only when the page asks for it; ga is passed on to the
             ' refresh.
@@ -784,7 +784,7 @@ Namespace ManagerProcedureForms
                 _logger.ErrorFormat("Ошибка при отправке статистики на Google: {0}", exc)
             End Try
 
-            AMAState.MainForm.ManagerTaskController.BreakCurrentTask(taskId, comment, CreditorClaims.WorkspaceState.CurrentUser.Id)
+            AMAState.MainForm.ManagerTaskController.IgnoreTask(taskId, comment, CreditorClaims.WorkspaceState.CurrentUser.Id)
 
             If REMOVE_FROM_CONTENT Then
                 AMAState.MainForm.RefreshCourtContent(ga)
@@ -817,7 +817,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Function ShowWarningIfDataTransferCannotStart() As Boolean Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.ShowWarningIfDataTransferCannotStart
-            Return AMAState.MainForm.ManagerTaskController.ShowWarningIfDataTransferCannotStart()
+            Return AMAState.MainForm.ManagerTaskController.ShowBlockingMessageIfNeeded()
         End Function
 
         ''' <summary>
@@ -835,7 +835,7 @@ Namespace ManagerProcedureForms
             Catch ex As Exception
                 _logger.ErrorFormat("Ошибка при отправке статистики на Google: {0}", ex)
             End Try
-            Return AMAState.MainForm.ManagerTaskController.CheckElrolorMessage(id, mpid, deptorRow)
+            Return AMAState.MainForm.ManagerTaskController.GetEfrsbMessagesJson(id, mpid, deptorRow)
         End Function
 
         Public Function GetViewContent() As String Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.GetViewContent
@@ -1032,7 +1032,7 @@ Namespace ManagerProcedureForms
                 Dim mpid = New Guid(manProcId)
                 Dim manProc As ManagerProcedureDS.ManagerProcedureRow = ManagerProcedureBO.GetByManProcId(mpid).ManagerProcedure(0)
 
-                Dim taskDescription As Global.GARTARO.Robot.IЗадача = AMAState.MainForm.ManagerTaskController.GetTaskById(New Guid(tID))
+                Dim taskDescription As Global.GARTARO.Robot.IЗадача = AMAState.MainForm.ManagerTaskController.FindTaskByGuid(New Guid(tID))
 
                 Dim taskName As String = taskDescription.Тип.Второстепенный
 

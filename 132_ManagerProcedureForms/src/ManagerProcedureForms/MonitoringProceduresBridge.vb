@@ -14,7 +14,7 @@ Public Class MonitoringProceduresBridge
     ''' </summary>
     Public Sub OpenManagerProcedureListDoc() Implements GARTARO.MonitoringProcedures.Main.IMonitoringProceduresBridge.OpenManagerProcedureListDoc
         Dim MP As MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
-        OBVEVO.Reports.BO.ReportBO.PrintManagerProcedureList(MP.AMAState.MainForm.gba.ProceduresList)
+        OBVEVO.Reports.BO.ReportBO.PrintManagerProcedureList(MP.AMAState.MainForm.ProceduresList)
         OBVEVO.Analytics.GoogleAnalytics.Instance().SendAction("Процедура", "Печать списка процедур", "Таблица Excel")
         MP.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Statistic_WithAutoProcedure, Nothing)
     End Sub

@@ -454,7 +454,7 @@ Public Class RegistryController
         ' In read-only state the procedure cannot be edited, so nothing opens. Warning state only
         ' shows a message and then continues.
         If procState = ValidationState.ReadOnlyState Then
-            Global.App.Analytics.CardIndex.A.Forms.FormProcedureReadonlyMessage.Show(Me.AMAState.MainForm)
+            Call New ProcedureReadOnlyDialog().Show(Me.AMAState.MainForm)
             Return
         End If
         If procState = ValidationState.WarningState Then
@@ -487,7 +487,7 @@ Public Class RegistryController
         'проверяем право редактирования процедуры
         Dim procState As ValidationState = LicenseManager3.GetProcedureState(Me.AMAState.ManProcId)
         If procState = ValidationState.ReadOnlyState Then
-            Global.App.Analytics.CardIndex.A.Forms.FormProcedureReadonlyMessage.Show(Me.AMAState.MainForm)
+            Call New ProcedureReadOnlyDialog().Show(Me.AMAState.MainForm)
             Return
         End If
         If procState = ValidationState.WarningState Then

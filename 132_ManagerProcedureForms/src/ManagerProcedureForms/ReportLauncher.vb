@@ -15,7 +15,7 @@ Public Class ReportLauncher
     Private Shared Function CheckProcedureState(ByVal procedureId As Guid, Optional ByVal owner As IWin32Window = Nothing) As Boolean
         Select Case LicenseManager3.GetProcedureState(procedureId)
             Case ValidationState.ReadOnlyState
-                Global.App.Analytics.CardIndex.A.Forms.FormProcedureReadonlyMessage.Show(owner)
+                Call New ProcedureReadOnlyDialog().Show(owner)
                 Return False
             Case ValidationState.WarningState
                 OBVEVO.Common.Alert.Warning(owner, OBVEVO.Common.Settings.Instance.ProcedureWarningOnlyMessage)

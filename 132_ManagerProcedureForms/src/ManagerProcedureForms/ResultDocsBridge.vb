@@ -105,8 +105,8 @@ Public Class ResultDocsBridge
     ''' Only dates are compared, so support stays active through the whole day of MaxSupportDate.
     ''' </summary>
     Public Function GetSupportIsActive() As Boolean Implements IRPAuthBridge.GetSupportIsActive
-        AppSession.nks()
-        Return AppSession.MaxSupportDate.Date >= Date.Now.Date
+        WorkspaceState.InitializeLicense()
+        Return WorkspaceState.MaxSupportDate.Date >= Date.Now.Date
     End Function
 
 
@@ -118,7 +118,7 @@ Public Class ResultDocsBridge
 
     Public Sub ShowActivateSupportForm() Implements IRPAuthBridge.ShowActivateSupportForm
         LicenseManager3.OpenRsitBuyPage()
-        AppSession.nks()
+        WorkspaceState.InitializeLicense()
     End Sub
 
 #End Region

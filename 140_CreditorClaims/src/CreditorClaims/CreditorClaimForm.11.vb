@@ -109,7 +109,7 @@ Partial Public Class CreditorClaimForm
         ' A read-only procedure stops here with nothing saved. A warning state only shows a
         ' message and then goes on.
         If state = ItemState.ReadOnlyState Then
-            FormProcedureReadonlyMessage.Show(Me)
+            Call New ProcedureReadonlyDialog().Show(Me)
             Exit Sub
         End If
         If state = ItemState.WarningState Then

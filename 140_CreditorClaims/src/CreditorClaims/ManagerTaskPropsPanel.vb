@@ -265,7 +265,7 @@ Namespace CreditorClaims
         ''' <remarks></remarks>
         Public Sub DoUpdateManagerTasks() Implements IManagerTaskPropsExternal.DoUpdateManagerTasks
             'Выполняем обновление данных в ДПМ
-            AMAState.MainForm.UpdateManagerTasks()
+            AMAState.MainForm.RefreshCourtContent("")
 
         End Sub
 
@@ -326,7 +326,7 @@ Namespace CreditorClaims
                 ' If the main window shows another case, it is switched to this panel's case. The
                 ' outgoing registry opened below then contains the rows just added.
                 If manualMailOutId <> CType(AMABaseController.Instance, MainController).AMAState.ManProcId Then
-                    CType(AMABaseController.Instance, MainController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
+                    CType(AMABaseController.Instance, MainController).SelectManagerProcedure(managerId, deptorId, procedureId)
                 End If
 
                 ' Opening the mail section, then the outgoing subsection, then refreshing brings
@@ -567,7 +567,7 @@ Namespace CreditorClaims
                 Me.Cursor = Cursors.WaitCursor
 
                 If manualMailOutId <> CType(AMABaseController.Instance, MainController).AMAState.ManProcId Then
-                    CType(AMABaseController.Instance, MainController).SetManagerAndProcIDs(managerId, deptorId, procedureId)
+                    CType(AMABaseController.Instance, MainController).SelectManagerProcedure(managerId, deptorId, procedureId)
                 End If
 
                 AMABaseController.Instance.DoCommand("MailSection")
@@ -892,10 +892,10 @@ Namespace CreditorClaims
 
 
             ' The task is marked completed whatever happened with the statistics above.
-            AMAState.MainForm.ManagerTaskController.SetCompleted(id, taskDate, WorkspaceState.CurrentUser.Id)
+            AMAState.MainForm.ManagerTaskController.MarkTaskDone(id, taskDate, WorkspaceState.CurrentUser.Id)
 
             If refreshProp Then
-                AMAState.MainForm.UpdateManagerTaskProperties(mailNumber)
+                AMAState.MainForm.RefreshCourtContent(mailNumber)
             End If
 
 
@@ -940,10 +940,10 @@ Namespace CreditorClaims
                 _log_.ErrorFormat("Ошибка при отправке статистики на Google: {0}", ex)
             End Try
 
-            AMAState.MainForm.ManagerTaskController.OnForcedIgnoreTask(id, taskDate, WorkspaceState.CurrentUser.Id)
+            AMAState.MainForm.ManagerTaskController.IgnoreTask(id, taskDate, WorkspaceState.CurrentUser.Id)
 
             If refreshProp Then
-                AMAState.MainForm.UpdateManagerTaskProperties(mailNumber)
+                AMAState.MainForm.RefreshCourtContent(mailNumber)
             End If
 
             Return True
@@ -979,7 +979,7 @@ Namespace CreditorClaims
         ''' </summary>
         ''' <returns></returns>
         Public Function ShowWarningIfDataTransferCannotStart() As Boolean Implements IManagerTaskPropsExternal.ShowWarningIfDataTransferCannotStart
-            Return AMAState.MainForm.ManagerTaskController.ShowWarningIfDataTransferCannotStart()
+            Return AMAState.MainForm.ManagerTaskController.ShowBlockingMessageIfNeeded()
         End Function
 
         ''' <summary>
@@ -1005,7 +1005,7 @@ Namespace CreditorClaims
                 _log_.ErrorFormat("Ошибка при отправке статистики на Google: {0}", ex)
             End Try
 
-            Return AMAState.MainForm.ManagerTaskController.DoCheckElrolorMessage(id, New Guid(debtorId), debtorRow)
+            Return AMAState.MainForm.ManagerTaskController.GetEfrsbMessagesJson(id, New Guid(debtorId), debtorRow)
         End Function
 
         ''' <summary>
@@ -1225,7 +1225,7 @@ Namespace CreditorClaims
                 Dim id = New Guid(manProdId)
                 Dim manprocDs = ManagerProcedureBO.GetByManProcId(id)
                 Dim manprocRow = manprocDs.ManagerProcedure(0)
-                Dim currentTask = AMAState.MainForm.ManagerTaskController.GetTaskById(New Guid(taskId))
+                Dim currentTask = AMAState.MainForm.ManagerTaskController.FindTaskByGuid(New Guid(taskId))
 
                 ' Publishing is dispatched on the task's secondary type. Types not listed here
                 ' only offer to open the personal account.

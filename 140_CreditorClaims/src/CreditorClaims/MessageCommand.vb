@@ -357,7 +357,7 @@ Namespace CreditorClaims
                 Exit Sub
             End If
 
-            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).A(
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).SelectManagerProcedure(
                 managerProcedure.manager_id, managerProcedure.deptor_id, managerProcedure.procedure_id)
 
             Dim templateId = Guid.Empty

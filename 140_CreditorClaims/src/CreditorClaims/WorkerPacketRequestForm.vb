@@ -660,7 +660,7 @@ Public Class WorkerPacketRequestForm
             ' If the workspace shows another procedure, it is switched to this form's one, so the
             ' new rows are in the list being refreshed.
             If Not procedureId = currentProcedureId Then
-                CType(AMABaseController.Instance, MainController).SetProcedureByManProcId(Me._managerId, Me._debtorId, Me._procedureId)
+                CType(AMABaseController.Instance, MainController).SelectManagerProcedure(Me._managerId, Me._debtorId, Me._procedureId)
             End If
             AMABaseController.Instance.DoCommand("MailSection")
             AMABaseController.Instance.DoCommand("MailOutSection")

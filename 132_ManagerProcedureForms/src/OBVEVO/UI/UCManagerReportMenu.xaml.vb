@@ -350,7 +350,7 @@ Partial Public Class UCManagerReportMenu
         Dim licenseStatus = LicenseManager3.GetProcedureState(CurrentState.ManProcId)
         Select Case licenseStatus
             Case ValidationState.ReadOnlyState
-                FormProcedureReadonlyMessage.Show(CurrentState.MainForm)
+                Call New ProcedureReadOnlyDialog().Show(CurrentState.MainForm)
                 Return False
             Case ValidationState.WarningState
                 Alert.Warning(CurrentState.MainForm, Settings.Instance.ProcedureWarningOnlyMessage)
