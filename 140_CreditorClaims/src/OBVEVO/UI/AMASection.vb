@@ -235,11 +235,11 @@ Namespace OBVEVO.UI
 			MyBase.New(sectionName, sectionCommand, imageBackgroundName)
 		End Sub
 		''' <summary>
-		''' Visible only when the host's debtor size is Max.
+		''' Visible only when the licence sets no limit on the number of debtors (MaxDebtors 0).
 		''' </summary>
 		Public Overrides ReadOnly Property IsVisible() As Boolean
 			Get
-				Return Launcher.Host.SizeDeptor = Enums.EnumSizeDeptor.Max
+				Return Launcher.Host.MaxDebtors = 0
 			End Get
 		End Property
 	End Class
