@@ -60,7 +60,7 @@ Public Class DebtorList
 
     Public Overrides Function CreateDialogNewObject() As System.Windows.Forms.Form
 
-        ' A deptor_limit above zero enforces the licensed debtor count. A missing license state or
+        ' A MaxDeptors above zero enforces the licensed debtor count. A missing license state or
         ' a zero limit means no limit. For example, with a limit of 5, creation is allowed while
         ' the manager has 0 to 4 debtors.
         If Launcher.CurrentLicense IsNot Nothing AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then

@@ -227,8 +227,8 @@ Namespace ManagerProcedureForms
 				Case "ServiceElrolorNewMessage"
 					isEnabled = AMAState.IsProcedureSelected
 				Case "ActionLog"
-					' Enabled only while frp equals 0.
-					isEnabled = Launcher.AppType = 0
+					' Enabled only while the licence sets no debtor limit (MaxDeptors 0).
+					isEnabled = Launcher.CurrentLicense.MaxDeptors = 0
 				Case "ServiceElrolorReceivingDemand"
 					isEnabled = AMAState.IsDebtorProcedureSelected AndAlso IsAMA
 				Case "ServiceFedresursArbitralDecree"

@@ -1301,7 +1301,7 @@ Public Class PacketRequestBridge
     ''' Editing the debtor INN is blocked only for the Pro edition with a positive ProRetroStatus.
     ''' </summary>
     Public Function IsEnableToEditDebtorInn() As Boolean Implements IPacketRequestBridge.IsEnableToEditDebtorInn
-        If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.AppType > 0 Then
+        If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
             Return False
         Else
             Return True

@@ -365,7 +365,7 @@ Public Class MailRegistryController
                     _newMailEntireDS.MailOut.ImportRow(mailRow)
                 Next
 
-                If OBVEVO.Common.Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+                If OBVEVO.Common.Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
                     LogRegistryDeletion(registryRow)
                 End If
 

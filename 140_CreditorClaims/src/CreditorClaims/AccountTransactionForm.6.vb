@@ -453,7 +453,7 @@ Partial Public Class AccountTransactionForm
             End If
 
             ' The change log is written only when NumberSetLogSave is 0.
-            If Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+            If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
                 WriteTransactionLog(mainRow)
             End If
 

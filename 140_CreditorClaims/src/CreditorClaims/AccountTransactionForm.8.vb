@@ -220,7 +220,7 @@ Partial Public Class AccountTransactionForm
         GetCreditorRegistryDS.CreditorClaim.AddCreditorClaimRow(claimRow)
         CreditorClaimBO.CreateWithTransaction(GetCreditorRegistryDS, "", _dbTransaction)
         SelectionCollateralPropertyController.SaveDataInDB(claimRow.claim_id, claimRow.is_mortgaged_property, GetSelectionList, _dbTransaction)
-        If Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+        If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
             WriteClaimLog(claimRow.claim_id, True)
         End If
 

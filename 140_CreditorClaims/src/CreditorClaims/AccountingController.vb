@@ -1057,8 +1057,8 @@ Public Class AccountingController
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function VerifyLogging() As Boolean
-        ' Logging runs only when the ASaveLog setting is on and Launcher.AppType is 0.
-        If OBVEVO.Common.Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+        ' Logging runs only when the ASaveLog setting is on and Launcher.Host.MaxDebtors is 0.
+        If OBVEVO.Common.Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
             Return True
         Else
             Return False

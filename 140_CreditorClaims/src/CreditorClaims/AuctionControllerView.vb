@@ -107,7 +107,7 @@ Public Class AuctionContentView
         ' back to the caller.
         Dim resultAsk = CreditorClaims.AuctionController.ShowOldSectionNotice()
         If (resultAsk) Then
-            CType(AMABaseController.Instance, MainController).DoCreateNewAuction()
+            CType(AMABaseController.Instance, MainController).ShowAuction2Section()
         End If
         Return resultAsk
     End Function

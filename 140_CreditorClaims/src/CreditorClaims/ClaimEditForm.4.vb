@@ -134,8 +134,8 @@ Partial Public Class ClaimEditForm
     End Sub
 
     Private Function ShouldLogChanges() As Boolean
-        ' Logging happens only when the setting is on and the application runs locally.
-        If (Settings.Instance.ASaveLog AndAlso (Launcher.AppType = AppTypeEnum.atLocal)) Then
+        ' Logging happens only when the setting is on and the licence sets no debtor limit.
+        If (Settings.Instance.ASaveLog AndAlso (Launcher.Host.MaxDebtors = 0)) Then
             Return True
         Else
             Return False

@@ -546,7 +546,7 @@ Namespace CreditorClaims
             End If
 
             ' Logging happens only when it is enabled and the host mode is 0.
-            If Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+            If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
                 Call LogClaimCreation(cl)
             End If
 

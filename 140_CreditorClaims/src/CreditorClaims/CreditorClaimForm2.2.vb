@@ -562,7 +562,7 @@ Partial Public Class CreditorClaimForm2
             SaveBuildingTotals(moveToOtherBuilding)
         End If
         ' The log is written only when logging is enabled and the host mode is 0.
-        If Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+        If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
             UpdateLogEntry(claimFilter.Claim)
         End If
     End Sub

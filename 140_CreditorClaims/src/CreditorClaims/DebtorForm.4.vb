@@ -208,8 +208,8 @@ Partial Public Class DebtorForm
 
                 llDeptorWorker.Visible = True
                 ' The name fields are editable only for user type 0.
-                txtFullName.Enabled = Launcher.AppType = 0
-                txtName.Enabled = Launcher.AppType = 0
+                txtFullName.Enabled = Launcher.Host.MaxDebtors = 0
+                txtName.Enabled = Launcher.Host.MaxDebtors = 0
             End If
 
             FillCategories()

@@ -19,9 +19,9 @@ Partial Public Class FormProperties
         ' This call is required by the Windows Form Designer.
         Me.InitializeComponent()
 
-        ' The log option is editable only for admins when Host.Mode is 0. A disabled box still
+        ' The log option is editable only for admins when Host.MaxDebtors is 0. A disabled box still
         ' loads and saves its stored value.
-        If Launcher.AppType = 0 Then
+        If Launcher.Host.MaxDebtors = 0 Then
             Me.cbSaveLog.Enabled = WorkspaceState.IsAdmin
         Else
             Me.cbSaveLog.Enabled = False

@@ -4,15 +4,10 @@ Imports OBVEVO.Data
 
 Namespace CreditorClaims
 
-    ''' <summary>How the program runs; audit logging and the action log need atLocal.</summary>
-    Public Enum AppTypeEnum
-        atLocal = 0
-    End Enum
-
     ''' <summary>
     ''' What the login form found at start: the licence of the manager who logged in (Host in this
-    ''' part's LicenseInfo, CurrentLicense in ManagerProcedureForms' copy; setting one sets both),
-    ''' how the program runs and the screen size; and the steps the admin form takes on its way
+    ''' part's LicenseInfo, CurrentLicense in ManagerProcedureForms' copy; setting one sets both)
+    ''' and the screen size; and the steps the admin form takes on its way
     ''' back to the login form.
     ''' </summary>
     Public Class Launcher
@@ -20,7 +15,6 @@ Namespace CreditorClaims
         Private Shared _host As LicenseInfo
         Private Shared _currentLicense As ManagerProcedureForms.LicenseInfo
 
-        Friend Shared AppType As AppTypeEnum = AppTypeEnum.atLocal
         Friend Shared IsSmallScreen As Boolean
         Friend Shared IsMediumScreen As Boolean
 

@@ -165,7 +165,7 @@ Namespace CreditorClaims
                     GARTARO.Data.CS.AttachedFile.AttachedFileHelper.TryDeleteFolder(GARTARO.Data.CS.AttachedFile.AttachedFileHelper.GetCurrentFilesPath(row.manproc_id, row.mail_id, DBCommon.MailTypeEnum.MailAgreement), AMAState.MainForm)
 
                     ' DATAMART-47: выводить запись в журнал действий
-                    If Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+                    If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
                         DeleteRowLog(row)
                     End If
 

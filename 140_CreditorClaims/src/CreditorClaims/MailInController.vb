@@ -353,7 +353,7 @@ Public Class MailInController
                 ' The deletion log is written only when log saving is on and the host log mode is
                 ' 0. It is built from the in-memory row, which still holds its values after the
                 ' record is deleted.
-                If OBVEVO.Common.Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+                If OBVEVO.Common.Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
                     ' Лог
                     DeleteMarkLog(m)
                 End If

@@ -258,9 +258,9 @@ Public Class MailOtherController
                 AttachedFileHelper.TryDeleteFolder(AttachedFileHelper.GetCurrentFilesPath( _
                     row.manproc_id, row.mail_id, DBCommon.MailTypeEnum.MailOther), AMAState.MainForm)
 
-                ' The audit entry is written only when ASaveLog is set and Launcher.AppType is
+                ' The audit entry is written only when ASaveLog is set and Launcher.Host.MaxDebtors is
                 ' 0.
-                If Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+                If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
                     SaveLog(row)
                 End If
             Next

@@ -2030,7 +2030,7 @@ Partial Public Class PacketRequestForm
     ''' The same licence condition as in ManagerProcedureForms.PacketRequestForm.
     ''' </summary>
     Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPacketRequest.IsEnableToEditDebtorInn
-        Return Not (OBVEVO.Common.Common.g_IsPro AndAlso Launcher.AppType > 0)
+        Return Not (OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0)
     End Function
 
     Public Function GetKO(queryText As String) As String Implements IExternalPacketRequest.GetKO

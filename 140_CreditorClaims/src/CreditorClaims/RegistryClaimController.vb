@@ -432,7 +432,7 @@ Namespace CreditorClaims
         Private Function IsActionLogActive() As Boolean
             ' Logs are written only when the setting is on and no background operation is running
             ' (DoingInThread is 0).
-            Return (Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0)
+            Return (Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0)
         End Function
 
         Private Sub AddLogDeletedRow(record As DataRow, ByVal logsController As LogsController)

@@ -540,7 +540,7 @@ Namespace CreditorClaims
                 CreditorClaimBO.Delete(AMAState.SelectedRows, True)
 
                 ' The deletion is logged only when logging is enabled and the host runs in mode 0.
-                If Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+                If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
                     CreditorRegistry_DeleteClaim()
                 End If
 

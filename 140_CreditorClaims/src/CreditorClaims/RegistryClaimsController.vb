@@ -294,7 +294,7 @@ Public Class RegistryClaimsController
 			CreditorClaimBO.Delete(AMAState.SelectedRows, writeToLog)
 			' The delete is logged only when ASaveLog is set and the app is either in enterprise
 			' mode or in import mode 0.
-			If Settings.Instance.ASaveLog AndAlso (Common.g_IsEnterprise OrElse Launcher.AppType = 0) Then
+			If Settings.Instance.ASaveLog AndAlso (Common.g_IsEnterprise OrElse Launcher.Host.MaxDebtors = 0) Then
 				WriteLogDelClaim()
 			End If
 			DoCommand("Refresh")

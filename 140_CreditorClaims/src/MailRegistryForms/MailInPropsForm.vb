@@ -896,7 +896,7 @@ Public Class MailInPropsForm
             MailInBO.Update(_mailDS, Nothing)
         End If
         ' Log entries are written only when the log setting is on and the host mode is 0.
-        If Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+        If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
             SaveLogs()
         End If
         ' Files are copied only after the row has been created or updated, into a folder created

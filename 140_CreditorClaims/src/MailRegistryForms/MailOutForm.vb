@@ -843,7 +843,7 @@ Public Class MailOutForm
             Addresses.DataMartStatistic.SendStatisticByName(CStr(485))
         End If
 
-        If Settings.[Instance].ASaveLog AndAlso CreditorClaims.Launcher.AppType = 0 Then
+        If Settings.[Instance].ASaveLog AndAlso CreditorClaims.Launcher.Host.MaxDebtors = 0 Then
             SetLog()
         End If
 

@@ -334,7 +334,7 @@ Public Class MailPropertiesForm
                 BO.MailOtherBO.Update(_dataSet)
             End If
             ' A log entry is written only when logging is enabled and Host.fom is 0.
-            If Global.OBVEVO.Common.Settings.Instance.ASaveLog AndAlso Global.CreditorClaims.Launcher.AppType = 0 Then
+            If Global.OBVEVO.Common.Settings.Instance.ASaveLog AndAlso Global.CreditorClaims.Launcher.Host.MaxDebtors = 0 Then
                 SaveLog()
             End If
             ' Attached files are copied only after the record has been written. Clearing the list

@@ -702,7 +702,7 @@ Namespace MailRegistryForms
 
                 ' The change log is written only when logging is on, the save is not silent and
                 ' the host mode is 0.
-                If Settings.Instance.ASaveLog And Not silent AndAlso Launcher.AppType = 0 Then
+                If Settings.Instance.ASaveLog And Not silent AndAlso Launcher.Host.MaxDebtors = 0 Then
                     SaveChangeLog()
                 End If
             Catch ex As Exception

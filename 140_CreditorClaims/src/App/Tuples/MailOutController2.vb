@@ -355,8 +355,8 @@ Public Class MailOutController2
                 End If
 
                 ' The deletion is written to the audit log only when log saving is on and
-                ' Launcher.AppType is 0.
-                If Settings.Instance.ASaveLog AndAlso Launcher.AppType = 0 Then
+                ' Launcher.Host.MaxDebtors is 0.
+                If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
                     LogsDeleteRow(mailOutRow)
                 End If
             Next
