@@ -138,7 +138,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Sub ShowActivateSupportForm() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.ShowActivateSupportForm
-            LicenseManager3.OpenRsitBuyPage()
+            LicenseManager3.OpenDordadorBuyPage()
             WorkspaceState.InitializeLicense()
             WebBrowser.Navigate(PathHelper.DataExchangeHtmlPath)
             SetContextMenuItemForInputElement()

@@ -357,7 +357,7 @@ Namespace ManagerProcedureForms
             Dim store As New LicenseStore()
             Try
                 Dim UD As DateTime
-                If Not store.Flags.ContainsKey("__UD__") Then
+                If Not store.Flags.ContainsName("__UD__") Then
                     UD = DateTime.Now
                 Else
                     UD = store.Flags("__UD__").AsDateTime
@@ -371,7 +371,7 @@ Namespace ManagerProcedureForms
         Public Shared Sub SetUsageDate()
             Dim store As New LicenseStore()
             Try
-                If Not store.Flags.ContainsKey("__UD__") Then
+                If Not store.Flags.ContainsName("__UD__") Then
                     store.Flags.Add(New ConfigItem("__UD__", DateTime.Now))
                 Else
                     store.Flags("__UD__").AsDateTime = DateTime.Now
@@ -385,7 +385,7 @@ Namespace ManagerProcedureForms
         Public Shared Sub EnsureUsageDate()
             Dim store As New LicenseStore()
             Try
-                If Not store.Flags.ContainsKey("__UD__") Then
+                If Not store.Flags.ContainsName("__UD__") Then
                     store.Flags.Add(New ConfigItem("__UD__", DateTime.Now))
                 End If
                 store.Save()

@@ -47,7 +47,7 @@ Public Class ExpiredLicenseBridge
     ''' </summary>
     Public Sub ClickBuy() Implements IBridgeExpiredLicense.ClickBuy
         Try
-            LicenseManager3.OpenRsitBuyPage()
+            LicenseManager3.OpenDordadorBuyPage()
         Catch
         End Try
     End Sub

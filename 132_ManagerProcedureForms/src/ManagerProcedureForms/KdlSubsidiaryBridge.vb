@@ -218,7 +218,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Sub ShowActivateSupportForm() Implements ISubsidiaryBridge.ShowActivateSupportForm
-            LicenseManager3.OpenRsitBuyPage()
+            LicenseManager3.OpenDordadorBuyPage()
             WorkspaceState.InitializeLicense()
         End Sub
 

@@ -79,7 +79,7 @@ Public Class LicenseManager
                 Dim licenseUnpacked As license_unpacked = JsonFunctions.ReadFromString(Of license_unpacked)(SLFunctions.DecryptLicenseGARTARO(licenseFile.license_envelope.license, licenseFile.license_envelope.license_signature))
                 Dim licenseChecker = New SLFunctions()
                 ' license_unpacked is attached to the result only after validation passes.
-                If licenseChecker.IsValidLicenseFromFile(licenseUnpacked, licenseFile.date_recording, licenseFile.hours_active_license, LicenseManager3.ProductEdition) Then
+                If licenseChecker.IsValidLicenseFromFile(licenseUnpacked, licenseFile.date_recording, licenseFile.hours_active_license, WorkspaceState.ProductEdition) Then
                     licenseFile.license_unpacked = licenseUnpacked
                     Return licenseFile
                 Else

@@ -116,11 +116,11 @@ Partial Public Class LicenseManager3
     Private Shared Sub HandleLicenseError(ByVal errorCode As String)
         Try
             Select Case GARTARO.ServerLicense.ErrorTypes.GetErrorTypeByCode(errorCode)
-                Case GARTARO.ServerLicense.ErrorTypes.Types.TrialExpired
+                Case GARTARO.ServerLicense.ErrorTypes.Types.ERROR_VALIDATE_TECHSUPPORT
                     Dim supportDialog As New SupportExpiredDialog
                     supportDialog.ShowDialog()
                     Environment.Exit(0)
-                Case GARTARO.ServerLicense.ErrorTypes.Types.ExceededNumberDevices
+                Case GARTARO.ServerLicense.ErrorTypes.Types.SUBSCRIPTION_EXPIRED
                     Dim errorDialog As New LicenseErrorDetailDialog
                     errorDialog.ShowDialog()
                     Environment.Exit(0)
@@ -133,7 +133,7 @@ Partial Public Class LicenseManager3
     Public Shared Function FetchLicenseFromServer() As GARTARO.ServerLicense.Models.license_response
         Dim response As New GARTARO.ServerLicense.Models.license_response
         Dim functions As GARTARO.ServerLicense.SLFunctions = CreateLicenseFunctions(Nothing, True)
-        If WorkspaceState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.NonRegistredCopy Then
+        If WorkspaceState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.NotRegistred Then
             WorkspaceState.InitializeLicense()
         End If
         Dim status As OBVEVO.WorkContext.StatusRegistred = WorkspaceState.GetStatusRegistred
@@ -158,7 +158,7 @@ Partial Public Class LicenseManager3
                 Return LoadTemporaryLicense(managerName)
             End If
             Dim functions As GARTARO.ServerLicense.SLFunctions = CreateLicenseFunctions(manager, True)
-            If WorkspaceState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.NonRegistredCopy Then
+            If WorkspaceState.GetStatusRegistred = OBVEVO.WorkContext.StatusRegistred.NotRegistred Then
                 WorkspaceState.InitializeLicense()
             End If
             Dim status As OBVEVO.WorkContext.StatusRegistred = WorkspaceState.GetStatusRegistred
@@ -184,10 +184,10 @@ Partial Public Class LicenseManager3
                 Logger.Debug("Расшифровка информации о лицензии успешно завершилась.")
                 Dim license As GARTARO.ServerLicense.Models.license_unpacked = JsonFunctions.ReadFromString(Of GARTARO.ServerLicense.Models.license_unpacked)(documentContent)
                 result.license_unpacked = license
-                If (license.dordador_login IsNot Nothing And Settings.Instance.ADordadorLogin <> license.dordador_login) Then
-                    Settings.Instance.ADordadorLogin = license.dordador_login
-                    Settings.Instance.ADordadorContract = license.dordador_login
-                    Settings.Instance.ADordadorPassword = license.dordador_password
+                If (license.rsit_login IsNot Nothing And Settings.Instance.ADordadorLogin <> license.rsit_login) Then
+                    Settings.Instance.ADordadorLogin = license.rsit_login
+                    Settings.Instance.ADordadorContract = license.rsit_login
+                    Settings.Instance.ADordadorPassword = license.rsit_password
                 End If
 
                 Logger.Debug("Запись информации о лицензии в файл временной лицензии..")

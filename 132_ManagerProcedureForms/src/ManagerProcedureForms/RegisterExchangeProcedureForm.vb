@@ -105,7 +105,7 @@ Partial Public Class RegisterExchangeProcedureForm
     End Function
 
     Public Sub ShowActivateSupportForm() Implements IExternalNewProcedureExchange.ShowActivateSupportForm
-        LicenseManager3.OpenRsitBuyPage()
+        LicenseManager3.OpenDordadorBuyPage()
         WorkspaceState.InitializeLicense()
         ' The page is reloaded after the purchase page so it reads the refreshed support state.
         WebBrowser.Navigate(PathHelper.ExchangeNewProcedureHtmlPath)

@@ -117,7 +117,7 @@ Public Class ResultDocsBridge
     End Function
 
     Public Sub ShowActivateSupportForm() Implements IRPAuthBridge.ShowActivateSupportForm
-        LicenseManager3.OpenRsitBuyPage()
+        LicenseManager3.OpenDordadorBuyPage()
         WorkspaceState.InitializeLicense()
     End Sub
 

@@ -71,7 +71,7 @@ Namespace ManagerProcedureForms
                                     })
 
 
-        Dim encryptor As New KeyedEncryptor(CipherKind.TripleDes)
+        Dim encryptor As New LicenseEncryptor(CipherAlgorithm.TripleDes)
         encryptor.IV = Encoding.UTF8.GetBytes(InitializationVector)
         writer.Write(Convert.ToBase64String(encryptor.Encrypt(Encoding.UTF8.GetBytes(json), Encoding.UTF8.GetBytes(Key))))
 
@@ -97,9 +97,9 @@ Namespace ManagerProcedureForms
             Dim text As String = reader.ReadToEnd()
             reader.Close()
 
-            Dim decryptor As New DecryptingWriter(CipherKind.TripleDes)
+            Dim decryptor As New LicenseDecryptor(CipherAlgorithm.TripleDes)
             decryptor.IV = Encoding.UTF8.GetBytes(InitializationVector)
-            session = GARTARO.ServerLicense.Models.JsonFunctions.ReadFromString(Of session_access_db)(Encoding.UTF8.GetString(decryptor.TransformData(Convert.FromBase64String(text), Encoding.UTF8.GetBytes(Key))))
+            session = GARTARO.ServerLicense.Models.JsonFunctions.ReadFromString(Of session_access_db)(Encoding.UTF8.GetString(decryptor.Decrypt(Convert.FromBase64String(text), Encoding.UTF8.GetBytes(Key))))
 
             lst.Add(session)
           Next
@@ -124,7 +124,7 @@ Namespace ManagerProcedureForms
     Public Shared Sub SaveLicense(license As String)
       Using writer As StreamWriter = File.CreateText(StorageFileNameLicense)
 
-        Dim encryptor As New KeyedEncryptor(CipherKind.TripleDes)
+        Dim encryptor As New LicenseEncryptor(CipherAlgorithm.TripleDes)
         encryptor.IV = Encoding.UTF8.GetBytes(InitializationVector)
         writer.Write(Convert.ToBase64String(encryptor.Encrypt(Encoding.UTF8.GetBytes(license), Encoding.UTF8.GetBytes(Key))))
       End Using
@@ -134,9 +134,9 @@ Namespace ManagerProcedureForms
       Dim result As String = String.Empty
       Using reader As StreamReader = IO.File.OpenText(StorageFileNameLicense)
         Dim text As String = reader.ReadToEnd()
-        Dim decryptor As New DecryptingWriter(CipherKind.TripleDes)
+        Dim decryptor As New LicenseDecryptor(CipherAlgorithm.TripleDes)
         decryptor.IV = Encoding.UTF8.GetBytes(InitializationVector)
-        result = Encoding.UTF8.GetString(decryptor.TransformData(Convert.FromBase64String(text), Encoding.UTF8.GetBytes(Key)))
+        result = Encoding.UTF8.GetString(decryptor.Decrypt(Convert.FromBase64String(text), Encoding.UTF8.GetBytes(Key)))
       End Using
       Return result
     End Function
@@ -144,7 +144,7 @@ Namespace ManagerProcedureForms
     Public Shared Sub SaveContract(contract As String)
       Dim writer As StreamWriter = File.CreateText(StorageFileNameContract)
 
-      Dim encryptor As New KeyedEncryptor(CipherKind.TripleDes)
+      Dim encryptor As New LicenseEncryptor(CipherAlgorithm.TripleDes)
       encryptor.IV = Encoding.UTF8.GetBytes(InitializationVector)
       writer.Write(Convert.ToBase64String(encryptor.Encrypt(Encoding.UTF8.GetBytes(contract), Encoding.UTF8.GetBytes(Key))))
 
@@ -158,9 +158,9 @@ Namespace ManagerProcedureForms
         Dim reader As StreamReader = IO.File.OpenText(StorageFileNameContract)
         Dim text As String = reader.ReadToEnd()
         reader.Close()
-        Dim decryptor As New DecryptingWriter(CipherKind.TripleDes)
+        Dim decryptor As New LicenseDecryptor(CipherAlgorithm.TripleDes)
         decryptor.IV = Encoding.UTF8.GetBytes(InitializationVector)
-        result = Encoding.UTF8.GetString(decryptor.TransformData(Convert.FromBase64String(text), Encoding.UTF8.GetBytes(Key)))
+        result = Encoding.UTF8.GetString(decryptor.Decrypt(Convert.FromBase64String(text), Encoding.UTF8.GetBytes(Key)))
       Catch ex As Exception
       End Try
       Return result
@@ -215,9 +215,9 @@ Namespace ManagerProcedureForms
           Dim reader As StreamReader = File.OpenText(StorageFileName)
           Dim text As String = reader.ReadToEnd()
           reader.Close()
-          Dim decryptor As New DecryptingWriter(CipherKind.TripleDes)
+          Dim decryptor As New LicenseDecryptor(CipherAlgorithm.TripleDes)
           decryptor.IV = Encoding.UTF8.GetBytes(InitializationVector)
-          [FromString](Encoding.UTF8.GetString(decryptor.TransformData(Convert.FromBase64String(text), Encoding.UTF8.GetBytes(Key))))
+          [FromString](Encoding.UTF8.GetString(decryptor.Decrypt(Convert.FromBase64String(text), Encoding.UTF8.GetBytes(Key))))
         End If
       Catch e As Exception
         If TypeOf e Is ConfigurationErrorsException Then Throw e
@@ -228,7 +228,7 @@ Namespace ManagerProcedureForms
 
     Public Sub Save()
       Dim writer As StreamWriter = File.CreateText(StorageFileName)
-      Dim encryptor As New KeyedEncryptor(CipherKind.TripleDes)
+      Dim encryptor As New LicenseEncryptor(CipherAlgorithm.TripleDes)
       encryptor.IV = Encoding.UTF8.GetBytes(InitializationVector)
       writer.Write(Convert.ToBase64String(encryptor.Encrypt(Encoding.UTF8.GetBytes(ToString()), Encoding.UTF8.GetBytes(Key))))
       writer.Flush()
@@ -281,7 +281,7 @@ Namespace ManagerProcedureForms
   Friend Class HashCalculator
     Public Shared Function ComputeChecksum(ByVal day As Integer, ByVal firstName As String, ByVal surname As String, ByVal patronym As String, ByVal year As Integer, ByVal month As Integer) As String
       Dim text As String = String.Format("D{0} {1} {2} {3} M{4} Y{5}", day, firstName.ToUpper(), surname.ToUpper(), patronym.ToUpper(), month, year)
-      Dim hash As New ICSharpCode.SharpZipLib.Checksums.Crc32()
+      Dim hash As New ICSharpCode.SharpZipLib.Checksum.Crc32()
       hash.Update(System.Text.Encoding.Default.GetBytes(text))
       Return hash.Value.ToString().PadLeft(10, "0"c)
     End Function

@@ -17,7 +17,7 @@ Friend Class ChecksumFormatter
     Public Shared Function ComputeChecksumCode(ByVal DayNumber As Integer, ByVal TerminalDocumentCode As String, ByVal Registrar As String, ByVal Code As String, ByVal YearNumber As Integer, ByVal MonthNumber As Integer) As String
         Dim lsCaseBookCheckSumma As String = String.Format("D{0} {1} {2} {3} M{4} Y{5}", CStr(DayNumber), TerminalDocumentCode.ToUpper, Registrar.ToUpper, Code.ToUpper, CStr(MonthNumber), CStr(YearNumber))
 
-        Dim lCrc32 As New ICSharpCode.SharpZipLib.Checksums.Crc32
+        Dim lCrc32 As New ICSharpCode.SharpZipLib.Checksum.Crc32
         lCrc32.Update(System.Text.Encoding.Default.GetBytes(lsCaseBookCheckSumma))
 
         ComputeChecksumCode = lCrc32.Value.ToString.PadLeft(10, "0"c)

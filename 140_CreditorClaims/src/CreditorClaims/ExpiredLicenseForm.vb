@@ -59,7 +59,7 @@ Public Class ExpiredLicenseBridge
         ' Намеренно пустой catch
         Try
             ' An exception here is ignored so that it never escapes into the script call.
-            LicenseManager.OpenRsitSite()
+            LicenseManager.OpenDordadorSite()
         Catch
         End Try
 

@@ -240,10 +240,10 @@ Partial Public Class LicenseManager
                 Dim license = JsonFunctions.ReadFromString(Of license_unpacked)(license_decrypt)
 
                 LicenseResponse.license_unpacked = license
-                If (Not license.dordador_login Is Nothing) And (Settings.Instance.ADordadorLogin <> license.dordador_login) Then
-                    Settings.Instance.ADordadorLogin = license.dordador_login
-                    Settings.Instance.ADordadorContract = license.dordador_login
-                    Settings.Instance.ADordadorPassword = license.dordador_password
+                If (Not license.rsit_login Is Nothing) And (Settings.Instance.ADordadorLogin <> license.rsit_login) Then
+                    Settings.Instance.ADordadorLogin = license.rsit_login
+                    Settings.Instance.ADordadorContract = license.rsit_login
+                    Settings.Instance.ADordadorPassword = license.rsit_password
                 End If
 
                 log.Debug("Запись информации о лицензии в файл временной лицензии..")

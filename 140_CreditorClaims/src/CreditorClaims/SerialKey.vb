@@ -338,7 +338,7 @@ Friend Class LicenseManager2
   Public Shared Function GetUsageDate() As Date
     Dim storage As New LicenseStorage
     Try
-      If Not storage.Flags.Contains("__UD__") Then
+      If Not storage.Flags.ContainsName("__UD__") Then
         Return Date.Now
       End If
       Return storage.Flags("__UD__").AsDateTime
@@ -350,7 +350,7 @@ Friend Class LicenseManager2
   Public Shared Sub SaveUsageDate()
     Dim storage As New LicenseStorage
     Try
-      If Not storage.Flags.Contains("__UD__") Then
+      If Not storage.Flags.ContainsName("__UD__") Then
         storage.Flags.Add(New ConfigItem("__UD__", Date.Now))
       Else
         storage.Flags("__UD__").AsDateTime = Date.Now
@@ -364,7 +364,7 @@ Friend Class LicenseManager2
   Public Shared Sub EnsureUsageFlag()
     Dim storage As New LicenseStorage
     Try
-      If Not storage.Flags.Contains("__UD__") Then
+      If Not storage.Flags.ContainsName("__UD__") Then
         storage.Flags.Add(New ConfigItem("__UD__", Date.Now))
       End If
       storage.Save()

@@ -18,7 +18,7 @@ Public Class SupportExpiredDialog
     ''' must move it.
     ''' </summary>
     Private Sub LinkLabel2_LinkClicked(sender As Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel2.LinkClicked
-        LicenseManager.OpenRsitSite()
+        LicenseManager.OpenDordadorSite()
     End Sub
 End Class
 End Namespace
