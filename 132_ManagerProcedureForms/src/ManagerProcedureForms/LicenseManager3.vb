@@ -24,6 +24,8 @@ Partial Public Class LicenseManager3
         LicenseManager2.HasLicense = True
         LicenseManager2.CurrentLicense = license
         LicenseManager2.ContractNumber = contractNumber
+        ' CreditorClaims' licence code reads the same licence from its own LicenseManager2.
+        CreditorClaims.LicenseManager.ApplyLicense(license, contractNumber)
     End Sub
 
     Private Shared Function BuildManagerList() As List(Of GARTARO.ServerLicense.Models.managers)

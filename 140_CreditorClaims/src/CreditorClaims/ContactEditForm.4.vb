@@ -431,7 +431,7 @@ Partial Public Class ContactEditForm
             End If
 
             ' The last argument is True only when both INN and OGRN are empty.
-            main.CreateAnalyticsRequisitionOrOpenResult(defaultType, row, String.IsNullOrEmpty(inn) AndAlso String.IsNullOrEmpty(ogrn))
+            main.OpenContactView(defaultType, row, String.IsNullOrEmpty(inn) AndAlso String.IsNullOrEmpty(ogrn))
         End If
     End Sub
 

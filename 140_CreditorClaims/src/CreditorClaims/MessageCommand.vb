@@ -147,7 +147,7 @@ Namespace CreditorClaims
                 Case 1
                     amaController.DoCommand("AnalyticsRequestHistoryWEB")
             End Select
-            amaController.A(rowAQ)
+            amaController.ApplyAnalyticsQuery(rowAQ)
 
         End Sub
 

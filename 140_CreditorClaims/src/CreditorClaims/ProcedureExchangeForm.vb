@@ -105,7 +105,7 @@ Partial Public Class ProcedureExchangeForm
     End Function
 
     Public Sub ShowActivateSupportForm() Implements IExternalNewProcedureExchange.ShowActivateSupportForm
-        LicenseManager.OpenRsitSite()
+        LicenseManager.OpenDordadorSite()
         ' The license is re-read after the site opens so the reloaded page reports the new support
         ' status.
         WorkspaceState.InitializeLicense()
