@@ -198,7 +198,7 @@ Public Class EfrsbMessagePoster
         ' base_url is shared, so every Client sees it. It is reassigned on each call so that a
         ' changed setting applies to the next request.
         Interop.Elrolor.Clients.Client.base_url = OBVEVO.Common.Settings.Instance.BaseEfrsbUrl
-        Dim creditorClaimOrder As New Interop.Elrolor.Clients.Client With {.license_token = ManagerProcedureForms.LicenseManager2.CurrentLicense.license_id}
+        Dim creditorClaimOrder As New Interop.Elrolor.Clients.Client With {.license_token = CreditorClaims.LicenseManager2.CurrentLicense.license_id}
         Dim nextTaskQueue As Interop.Elrolor.Clients.MessageRow = Nothing
         ' Failures are logged but not rethrown. The caller then gets Nothing, the same result as
         ' when no message was returned.

@@ -865,7 +865,7 @@ Namespace BackgroundTasks
         End Sub
 
         Public Function GetIsTrial() As Boolean Implements IExternalPacketRequestBank.GetIsTrial
-            Return Launcher.CurrentLicense.IsTrial
+            Return Launcher.Host.IsTrial
         End Function
 
         Public Sub AlertInfo(ByVal message As String) Implements IExternalPacketRequestBank.AlertInfo

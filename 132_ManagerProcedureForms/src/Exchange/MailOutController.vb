@@ -310,7 +310,7 @@ Public Class MailOutController
                 End If
             End If
 
-            If Settings.Instance.ASaveLog AndAlso Launcher.CurrentLicense.MaxDeptors = 0 Then
+            If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
                 DeleteMailLog(row)
             End If
         Next

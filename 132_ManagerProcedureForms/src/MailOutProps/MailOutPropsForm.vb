@@ -1040,7 +1040,7 @@ Partial Public Class MailOutPropsForm
         If cbResponseWaiting.Checked Then App.Analytics.CardIndex.DataMartStatisticSender.SendStatisticBySection(CStr(485))
 
         ' Описываем лог создания записи или изменения \ удаления свойств
-        If Settings.Instance.ASaveLog AndAlso Launcher.CurrentLicense.MaxDeptors = 0 Then
+        If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
             LogRowChanged()
         End If
 

@@ -49,9 +49,9 @@ Public Class AboutForm
         sb.Append(ControlChars.NewLine)
 
         'Заполняем информации о номере договора тех. поддержки, если таковой имеется
-        If Not String.IsNullOrEmpty(Launcher.CurrentLicense.ContractNumber) Then
+        If Not String.IsNullOrEmpty(Launcher.Host.ContractNumber) Then
             ' Written only when the licence state holds a non-empty contract number.
-            sb.Append("Договор: " + Launcher.CurrentLicense.ContractNumber).Append(ControlChars.NewLine)
+            sb.Append("Договор: " + Launcher.Host.ContractNumber).Append(ControlChars.NewLine)
         End If
 
         Dim strefir_regnum = String.Empty

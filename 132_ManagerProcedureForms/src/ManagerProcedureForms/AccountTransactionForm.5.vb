@@ -466,7 +466,7 @@ Namespace ManagerProcedureForms
                     End If
 
                 End If
-                If Settings.Instance.ASaveLog AndAlso Launcher.CurrentLicense.MaxDeptors = 0 Then LogTransactionChange(newTransaction)
+                If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then LogTransactionChange(newTransaction)
 
                 ' The transaction rows are written before the claim that takes transaction_id
                 ' below, both inside the same database transaction.

@@ -202,7 +202,7 @@ Partial Public Class AccountTransactionForm
                                                        newCreditorClaimRow.is_mortgaged_property, Me.GetSelectionList,
                                                        _dbTransaction)
 
-    If Settings.Instance.ASaveLog AndAlso Launcher.CurrentLicense.MaxDeptors = 0 _
+    If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 _
       Then
       Me.LogClaimChanges(newCreditorClaimRow.claim_id, True)
     End If

@@ -361,7 +361,7 @@ Namespace ManagerProcedureForms
                                         False,
                                         FolderId,
                                         "",
-                                        Launcher.CurrentLicense.IsTrial,
+                                        Launcher.Host.IsTrial,
                                         "")
                             ' A failed generation reloads the archive and parameters and abandons
                             ' the rest, including opening the document.
@@ -403,7 +403,7 @@ Namespace ManagerProcedureForms
                                                                     cbCopyFile.Checked,
                                                                     FolderId,
                                                                     "",
-                                                                    Launcher.CurrentLicense.IsTrial,
+                                                                    Launcher.Host.IsTrial,
                                                                     "")
                                 If doc Is Nothing Then
                                     ' отчет не сгенерирован
@@ -435,7 +435,7 @@ Namespace ManagerProcedureForms
                                         False,
                                         FolderId,
                                         "",
-                                        Launcher.CurrentLicense.IsTrial,
+                                        Launcher.Host.IsTrial,
                                         "")
                         If doc Is Nothing Then
                             ' отчет не сгенерирован
@@ -468,7 +468,7 @@ Namespace ManagerProcedureForms
                                                                 cbCopyFile.Checked,
                                                                 FolderId,
                                                                 "",
-                                                                Launcher.CurrentLicense.IsTrial,
+                                                                Launcher.Host.IsTrial,
                                                                 "")
                             If doc Is Nothing Then
                                 ' отчет не сгенерирован
@@ -539,7 +539,7 @@ Namespace ManagerProcedureForms
                                                         cbCopyFile.Checked,
                                                         FolderId,
                                                         "",
-                                                        Launcher.CurrentLicense.IsTrial,
+                                                        Launcher.Host.IsTrial,
                                                         "")
                     If doc Is Nothing Then
                         ' отчет не сгенерирован
@@ -555,7 +555,7 @@ Namespace ManagerProcedureForms
                 ' This flag is True only when the manager's name equals this fixed test name. It
                 ' is passed alongside the license trial flag.
                 Dim isTrial As Boolean = ManagerBO.GetManagerName(Me._managerId).Equals("Тестов Тест Тестович")
-                GenerationBO.OpenDocument(doc.Value, Launcher.CurrentLicense.IsTrial, isTrial, False, "", FolderId)
+                GenerationBO.OpenDocument(doc.Value, Launcher.Host.IsTrial, isTrial, False, "", FolderId)
 
                 ' After the document is opened, the edited fields go back to their display text.
                 ' AcceptChanges marks the rows unchanged so that these restorations do not count

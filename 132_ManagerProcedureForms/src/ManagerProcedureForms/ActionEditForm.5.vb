@@ -198,7 +198,7 @@ Namespace ManagerProcedureForms
 
             ' The third argument is True only for one fixed manager name.
             Call OBVEVO.Reports.BO.GenerationBO.OpenDocument(
-                sId, Launcher.CurrentLicense.IsTrial, IIf(
+                sId, Launcher.Host.IsTrial, IIf(
                 OBVEVO.Data.BO.ManagerBO.GetManagerName(_managerId, False, Nothing, False, Nothing).Equals("Тестов Тест Тестович"), True, False), False, "", FolderId)
 
             ' The grid is reloaded so it shows the regenerated document in place of the deleted

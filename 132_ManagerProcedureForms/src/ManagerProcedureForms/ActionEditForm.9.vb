@@ -330,7 +330,7 @@ Namespace ManagerProcedureForms
                     End If
                     ' The manager is treated as a test manager only on an exact full-name match.
                     Dim isTestManager As Boolean = CBool(IIf(ManagerBO.GetManagerName(_managerId, False, Nothing, False, Nothing).Equals("Тестов Тест Тестович"), True, False))
-                    GenerationBO.OpenDocument(CType(.Item(.CurrentRowIndex, 0), Guid), Launcher.CurrentLicense.IsTrial, isTestManager, False, "", FolderId)
+                    GenerationBO.OpenDocument(CType(.Item(.CurrentRowIndex, 0), Guid), Launcher.Host.IsTrial, isTestManager, False, "", FolderId)
                     Dim controller As MainController = CType(AMABaseController.Instance, MainController)
                     controller.DoSendStatisticToDatamart(DMStatisticSections.ArchiveDocumentOpened, Nothing)
                     ' Buckets are 0–30, 31–180 and over 180 days. An unknown creation date gives 0

@@ -95,7 +95,7 @@ Public Class AdminForm
 
         ' The response is loaded only when LicenseManager2 has no licence; otherwise it stays
         ' Nothing and neither token is set.
-        If Not LicenseManager2.HasLicense Then
+        If Not LicenseManager2.IsLicensed Then
             slicense_response = LicenseManager3.LoadLicense(Nothing, "", "", "")
         End If
 
@@ -155,10 +155,10 @@ Public Class AdminForm
         ' licence dialog opens only for a prepared database when both return False. If managers
         ' still cannot be refreshed after the dialog, the form closes and the remaining checks are
         ' skipped.
-        If WorkspaceState.GetStatusDB(True) = StatusDB.Ok AndAlso (Not LicenseManager2.RefreshAllManagers() And Not LicenseManager2.IsLicenseValid()) Then
+        If WorkspaceState.GetStatusDB(True) = StatusDB.Ok AndAlso (Not LicenseManager2.ActivateAnyManager() And Not LicenseManager2.HasValidLicense()) Then
             Dim frm As New LicenceManagerForm
             frm.ShowDialog()
-            If Not LicenseManager2.RefreshAllManagers() Then
+            If Not LicenseManager2.ActivateAnyManager() Then
                 Me.Close()
                 Return
             End If
@@ -191,7 +191,7 @@ Public Class AdminForm
 
     Private Function HasValidLicense() As Boolean
         ' A missing licence state counts as invalid; trial, expired or lapsed support also fail.
-        Return Launcher.CurrentLicense IsNot Nothing AndAlso Not Launcher.CurrentLicense.IsSupportExpired AndAlso Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsExpired
+        Return Launcher.Host IsNot Nothing AndAlso Not Launcher.Host.IsSupportExpired AndAlso Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsExpired
     End Function
 
     Private _adminViewModel As AdminPanelViewModel

@@ -162,11 +162,11 @@ Namespace ManagerProcedureForms
         Public Function IsBackgroundAllowed() As Boolean
             ' Without a current license, background exchange is never allowed. Otherwise it
             ' requires unexpired support, a non-trial license and a database that is not local.
-            If Launcher.CurrentLicense Is Nothing Then
+            If Launcher.Host Is Nothing Then
                 Return False
             End If
 
-            Return (Not Launcher.CurrentLicense.IsSupportExpired) AndAlso (Not Launcher.CurrentLicense.IsTrial) AndAlso (Not OBVEVO.Common.Settings.Instance.IsLocalDB)
+            Return (Not Launcher.Host.IsSupportExpired) AndAlso (Not Launcher.Host.IsTrial) AndAlso (Not OBVEVO.Common.Settings.Instance.IsLocalDB)
         End Function
 
         Private Sub CalculateFullExchangeDate()
@@ -352,11 +352,11 @@ Namespace ManagerProcedureForms
                 .LogFilePath = GetLogFilePath(DateTime.Now)
                 .Procedures = GetProcedures(isPartial)
                 .Token = LicenseManager2.CurrentLicense.license_id
-                .ContractNumber = LicenseManager2.ContractNumber
+                .ContractNumber = LicenseManager2.DefaultContractNumber
                 .ProductEdition = WorkspaceState.ProductEdition
                 .ContentSyncPath = activeSettings.ContentSyncPath
                 .SendKmForBidding = activeSettings.SendKmForBidding
-                .IsSendDebtorsDebt = Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired AndAlso HasClientSupport()
+                .IsSendDebtorsDebt = Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsSupportExpired AndAlso HasClientSupport()
                 .LoadControlPersons = activeSettings.LoadControlPersons AndAlso HasClientSupport()
                 .BackgroundTasksSettings = activeSettings.BackgroundTasksSettings
             End With

@@ -18,11 +18,11 @@ Public Class CompoundKeyForm
     Cursor = Cursors.WaitCursor
     Try
       lbLicense.BeginUpdate()
-      lbLicense.DataSource = LicenseManager2.GetManagerList(True)
+      lbLicense.DataSource = LicenseManager2.ListManagers(True)
       For i As Integer = 0 To lbLicense.Items.Count - 1
         Dim ck As LicenseInfo = CType(lbLicense.Items(i), LicenseInfo)
         ' Managers with an invalid or expired key start checked.
-        lbLicense.SetItemChecked(i, Not ck.IsKeyValid OrElse ck.IsExpired)
+        lbLicense.SetItemChecked(i, Not ck.IsRegistered OrElse ck.IsExpired)
       Next
       lbLicense.EndUpdate()
       ' Saving stays disabled until at least one manager is checked.
@@ -69,9 +69,9 @@ Public Class CompoundKeyForm
     Dim arr As New ArrayList()
     Dim licW As LicenseInfo
     For Each licW In lbLicense.CheckedItems
-      arr.Add(LicenseManager2.CreateManager(licW.LastName, licW.MiddleName, licW.FirstName, licW.ElrolorNumber, True))
+      arr.Add(LicenseManager2.AddManager(licW.LastName, licW.MiddleName, licW.FirstName, licW.ElrolorNumber, True))
     Next
-    Return LicenseCrypto.BuildEncryptedRequest(arr)
+    Return LicenseKeys.BuildSignedRequest(arr)
   End Function
 End Class
 End Namespace

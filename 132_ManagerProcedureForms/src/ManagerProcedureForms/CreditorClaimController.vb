@@ -393,7 +393,7 @@ Public Class CreditorClaimController
 
   Private Function IsNeedAddLogs() As Boolean
     ' Logging needs both the save-log setting and the risk flag of the license.
-    If Settings.Instance.ASaveLog AndAlso Launcher.CurrentLicense.MaxDeptors = 0 Then
+    If Settings.Instance.ASaveLog AndAlso Launcher.Host.MaxDebtors = 0 Then
       Return True
     Else
       Return False

@@ -794,7 +794,7 @@ Namespace ManagerProcedureForms
             ' %QUERY is left as literal text for the consumer of these settings to replace with
             ' the search string.
             Dim SearchUrl As String = String.Format("{0}/rest/company?auth_token={1}&query=%QUERY&limit=20&offset=0&ver={2}&options[category]=&options[region]=&options[city]=&options[street]=&options[ogrn]=&options[inn]=&options[okpo]=&options[bik]=&options[kpp]=&options[court]=", ALinkAnalytics, token, ver)
-            Dim SupportActive As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now OrElse Launcher.CurrentLicense.IsTrial
+            Dim SupportActive As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now OrElse Launcher.Host.IsTrial
             Return New SearchSettings With {
                 .SearchAvailable = flag,
                 .Token = token,
@@ -811,7 +811,7 @@ Namespace ManagerProcedureForms
         ''' are not rethrown. An empty INN is sent as an empty string.
         ''' </summary>
         Public Shared Function GetCreditorBankRequisites(ByVal inn As String, ByVal regionCode As String) As CreditorRequisiteResponse
-            Dim contractNumber As String = LicenseManager2.ContractNumber
+            Dim contractNumber As String = LicenseManager2.DefaultContractNumber
             Dim regionOkato As String = String.Empty
             inn = If(String.IsNullOrEmpty(inn), String.Empty, inn)
 
@@ -867,7 +867,7 @@ Namespace ManagerProcedureForms
                     End If
                     If ((Not (Not String.IsNullOrEmpty(regionOkato)))) Then
                         Dim rbnkClient As Client = New Client(Settings.Instance.RbnkLink)
-                        Dim contractNumber As String = LicenseManager2.ContractNumber
+                        Dim contractNumber As String = LicenseManager2.DefaultContractNumber
                         Dim creditorInn As String = If(String.IsNullOrEmpty(creditor.ИНН), String.Empty, creditor.ИНН)
                         Dim debtorInn As String = If(debtor.IsinnNull() OrElse String.IsNullOrEmpty(debtor.inn), String.Empty, debtor.inn)
                         Dim bankName As String = If(String.IsNullOrEmpty(creditor.БанковскиеАтрибуты.Банк.Наименование), String.Empty, creditor.БанковскиеАтрибуты.Банк.Наименование)

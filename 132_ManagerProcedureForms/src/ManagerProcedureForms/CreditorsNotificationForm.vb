@@ -1088,21 +1088,21 @@ Partial Public Class CreditorsNotificationForm
             ' With Pro and an access level above zero, names and INN from the page are replaced by
             ' stored values, and name and fullname are restored after filling, so none of them
             ' change here. IsEnableToEditDebtorInn uses the same condition.
-            If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
+            If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0 Then
                 debtorInfo.LastName = oldDebtorLastName
                 debtorInfo.FirstName = oldDebtorFirstName
                 debtorInfo.MiddleName = oldDebtorMiddleName
                 debtorInfo.INN = _deptor.inn
             End If
             DebtorPropsUtils.FillByDebtorInfo(_deptor, debtorInfo)
-            If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
+            If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0 Then
                 _deptor.name = oldDebtorName
                 _deptor.fullname = oldDebtorFullName
             End If
 
             ' The record is saved before folders are renamed, so a rename failure has to put the
             ' old names back.
-            OBVEVO.Data.BO.DeptorBO.Update(_deptorSet, OBVEVO.Data.BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
+            OBVEVO.Data.BO.DeptorBO.Update(_deptorSet, OBVEVO.Data.BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
             Dim fullDebtorName = $"{_deptor.last_name.Trim()} {_deptor.first_name.Trim()} {_deptor.middle_name.Trim()}"
             fullDebtorName = fullDebtorName.Trim()
             ' Folders are renamed only when the normalized old and new names differ.
@@ -1141,7 +1141,7 @@ Partial Public Class CreditorsNotificationForm
     Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPacketCreditorsNotification.IsEnableToEditDebtorInn
 
         'Нельзя изменять ИНН должника если процедура заведена - DM-405
-        If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
+        If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0 Then
             Return False
         End If
         Return True

@@ -134,7 +134,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Function GetIsTrial() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.GetIsTrial
-            Return Launcher.CurrentLicense.IsTrial
+            Return Launcher.Host.IsTrial
         End Function
 
         Public Sub ShowActivateSupportForm() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.ShowActivateSupportForm
@@ -562,11 +562,11 @@ Namespace ManagerProcedureForms
             transferSettings.ContentSyncPath = dataExchangeSett.ContentSyncPath
             transferSettings.Procedures = proceduresListForTransferData
             transferSettings.Token = LicenseManager2.CurrentLicense.license_id
-            transferSettings.ContractNumber = LicenseManager2.ContractNumber
+            transferSettings.ContractNumber = LicenseManager2.DefaultContractNumber
             transferSettings.ProductEdition = WorkspaceState.ProductEdition
             transferSettings.SendKmForBidding = dataExchangeSett.SendKmForBidding
 
-            transferSettings.IsSendDebtorsDebt = Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired AndAlso HasMimelioSubscription()
+            transferSettings.IsSendDebtorsDebt = Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsSupportExpired AndAlso HasMimelioSubscription()
             transferSettings.LoadControlPersons = dataExchangeSett.LoadControlPersons AndAlso HasMimelioSubscription()
 
             transferSettings.BackgroundTasksSettings = dataExchangeSett.BackgroundTasksSettings

@@ -195,7 +195,7 @@ Namespace ManagerProcedureForms
                 If Not datamartHelper.TryAuthByPassword(datamartClient, currentManagerId) Then Return False
             Else
                 Dim licenseId As String = LicenseManager2.CurrentLicense.license_id
-                Dim contractNumber As String = LicenseManager2.ContractNumber
+                Dim contractNumber As String = LicenseManager2.DefaultContractNumber
 
                 If Not datamartHelper.TryAuthByTokenWithManagerData(datamartClient, currentManagerId, licenseId,
                     contractNumber) Then Return False
@@ -575,7 +575,7 @@ Namespace ManagerProcedureForms
             transferSettings.ContentSyncPath = Nothing
             transferSettings.Procedures = procedures
             transferSettings.Token = licenseId
-            transferSettings.ContractNumber = LicenseManager2.ContractNumber
+            transferSettings.ContractNumber = LicenseManager2.DefaultContractNumber
             transferSettings.ProductEdition = WorkspaceState.ProductEdition
             transferSettings.SendKmForBidding = True
             transferSettings.IsSendDebtorsDebt = False

@@ -42,7 +42,7 @@ Namespace ManagerProcedureForms
         Public ReadOnly Property HasSupportLicense As Boolean Implements IDebtorDebtBridge.HasSupportLicense
             Get
                 ' A trial licence never counts as supported, whatever its support expiry.
-                Return Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired
+                Return Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsSupportExpired
             End Get
         End Property
 
@@ -270,7 +270,7 @@ Namespace ManagerProcedureForms
                 Return authHelper.TryAuthByPassword(client, WorkspaceState.CurrentManagerId)
             Else
                 Dim licenseId As String = LicenseManager2.CurrentLicense.license_id
-                Dim workplaceKey As String = Launcher.CurrentLicense.ContractNumber
+                Dim workplaceKey As String = Launcher.Host.ContractNumber
                 Return authHelper.TryAuthByTokenWithManagerData(client, WorkspaceState.CurrentManagerId, licenseId, workplaceKey)
             End If
         End Function

@@ -28,7 +28,7 @@ Public Class DebtorFolderRenameHandler
                 debtorRow.middle_name = middleName
             End If
             debtorRow.name = name
-            OBVEVO.Data.BO.DeptorBO.Update(debtorDS, OBVEVO.Data.BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
+            OBVEVO.Data.BO.DeptorBO.Update(debtorDS, OBVEVO.Data.BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
         Catch manager_exp As Exception
             m_log.Error("Произошла ошибка при переименовании должника обратно из-за ошибки переименования папок.", manager_exp)
         End Try

@@ -63,10 +63,10 @@ Public Class DebtorList
         ' A MaxDeptors above zero enforces the licensed debtor count. A missing license state or
         ' a zero limit means no limit. For example, with a limit of 5, creation is allowed while
         ' the manager has 0 to 4 debtors.
-        If Launcher.CurrentLicense IsNot Nothing AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
+        If Launcher.Host IsNot Nothing AndAlso Launcher.Host.MaxDebtors > 0 Then
 
             Dim deptor = DeptorBO.GetByManagerId(WorkspaceState.CurrentManagerId, True)
-            If deptor.Deptor.Count < Launcher.CurrentLicense.MaxDeptors Then
+            If deptor.Deptor.Count < Launcher.Host.MaxDebtors Then
 
                 Dim f As New DebtorLimitDialog(WorkspaceState.CurrentManagerId, deptor.Deptor.Count)
                 ' Returns Nothing when the limit dialog is cancelled. The limit id that is chosen
@@ -94,8 +94,8 @@ Public Class DebtorList
         ' Loaded before the limit check because the same dataset also receives the new row in
         ' GetDeptor.
         Dim deptor = DeptorBO.GetByManagerId(WorkspaceState.CurrentManagerId, True)
-        If Launcher.CurrentLicense IsNot Nothing AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
-            If deptor.Deptor.Count < (Launcher.CurrentLicense.MaxDeptors) Then
+        If Launcher.Host IsNot Nothing AndAlso Launcher.Host.MaxDebtors > 0 Then
+            If deptor.Deptor.Count < (Launcher.Host.MaxDebtors) Then
 
                 Return GetDeptor(contactLite, deptor, forceEdit, showEditor)
 

@@ -100,7 +100,7 @@ Namespace ManagerProcedureForms
                     .Exception_Message = _exceptionMessage,
                     .Exception_StackTrace = _exceptionStackTrace,
                     .Module = _moduleName,
-                    .ContractNumber = LicenseManager2.ContractNumber _
+                    .ContractNumber = LicenseManager2.DefaultContractNumber _
                     }
 
                 If _collectDiagnosticFiles Then

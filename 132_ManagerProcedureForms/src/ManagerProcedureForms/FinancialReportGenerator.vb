@@ -817,7 +817,7 @@ Public Class FinancialReportGenerator
             Dim isTest As Boolean = IIf(ManagerBO.GetManagerName(mdlManager, False, Nothing, False, Nothing).Equals("Тестов Тест Тестович"), True, False)
 
 
-            If (Launcher.CurrentLicense.IsTrial AndAlso isTest) Then
+            If (Launcher.Host.IsTrial AndAlso isTest) Then
                 OBVEVO.Reports.BO.ComBO.OpenDocumentInPDF(testSaveasExe)
                 ProcArgs.State = State.FinishedLoading
                 LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.Generate, SectionType.Documents, "Document")

@@ -223,7 +223,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Public Function GetIsTrial() As Boolean Implements ISubsidiaryBridge.GetIsTrial
-            Return Launcher.CurrentLicense.IsTrial
+            Return Launcher.Host.IsTrial
         End Function
 
         Public Sub OpenPacketRequest(manProcId As Guid, owner As Form) Implements ISubsidiaryBridge.OpenPacketRequest
@@ -337,7 +337,7 @@ Namespace ManagerProcedureForms
             transSettings.ContentSyncPath = Nothing
             transSettings.Procedures = transProcedures
             transSettings.Token = token
-            transSettings.ContractNumber = LicenseManager2.ContractNumber
+            transSettings.ContractNumber = LicenseManager2.DefaultContractNumber
             transSettings.ProductEdition = WorkspaceState.ProductEdition
             transSettings.SendKmForBidding = False
             transSettings.IsSendDebtorsDebt = False

@@ -90,7 +90,7 @@ Public Class LicenceManagerForm
                 ColumnHeader2.Width = lbLicence.Width - ColumnHeader1.Width - 25
             End If
             ' An empty list or an unverified workplace opens the new-manager search right away.
-            If (lbLicence.Items.Count = 0) Or Not LicenseManager2.IsVerified Then
+            If (lbLicence.Items.Count = 0) Or Not LicenseManager2.IsUpdateRequired Then
                 btnNew_Click(btnNew, EventArgs.Empty)
             End If
         Finally
@@ -116,9 +116,9 @@ Public Class LicenceManagerForm
         lbLicence.BeginUpdate()
         lbLicence.Items.Clear()
 
-        Dim lics As ArrayList = LicenseManager2.GetManagerList(True)
+        Dim lics As ArrayList = LicenseManager2.ListManagers(True)
         For Each llic As LicenseInfo In lics
-            Dim lvi As ListViewItem = lbLicence.Items.Add(llic.RegistrarName)
+            Dim lvi As ListViewItem = lbLicence.Items.Add(llic.DisplayName)
             lvi.Tag = llic
             lvi.SubItems.Add(llic.KeyState)
             ' An invalid key keeps the WaitForKey icon. A valid trial key shows PartialKey until
@@ -126,10 +126,10 @@ Public Class LicenceManagerForm
             ' then PartialKey.
             lvi.ImageIndex = KeyIconIndex.WaitForKey
 
-            If llic.IsKeyValid AndAlso llic.IsTrial Then
+            If llic.IsRegistered AndAlso llic.IsTrial Then
                 lvi.ImageIndex = IIf(Not llic.IsExpired, KeyIconIndex.PartialKey, KeyIconIndex.WaitForKey)
             End If
-            If llic.IsKeyValid AndAlso Not llic.IsTrial Then
+            If llic.IsRegistered AndAlso Not llic.IsTrial Then
                 lvi.ImageIndex = IIf(Not llic.IsSupportExpired, KeyIconIndex.Key, KeyIconIndex.PartialKey)
             End If
         Next
@@ -150,11 +150,11 @@ Public Class LicenceManagerForm
         While True
             Dim f_licence As New ManagerSearchForm2(ManagerSearchForm2.SearchMode.Full, False)
             f_licence.ShowDialog()
-            If LicenseManager2.HasLicense Then
+            If LicenseManager2.IsLicensed Then
                 Close()
                 Exit Sub
             Else
-                If Not LicenseManager2.IsVerified Then
+                If Not LicenseManager2.IsUpdateRequired Then
                     If Alert.OkCancel(Nothing, "Для продолжения работы необходимо активировать рабочее место. Нажмите ОК для продолжения, либо Отменить для завершения работы.") Then
                         Continue While
                     Else
@@ -183,7 +183,7 @@ Public Class LicenceManagerForm
 
     Private Sub btnDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDelete.Click
         If (lbLicence.SelectedItems.Count = 1) AndAlso Alert.YesNo(Me, "Вы действительно хотите удалить этот регистрационный запрос?") Then
-            LicenseManager2.DeleteManager(CType(lbLicence.SelectedItems(0).Tag, LicenseInfo).RegistrarName)
+            LicenseManager2.DeleteManager(CType(lbLicence.SelectedItems(0).Tag, LicenseInfo).DisplayName)
             FillList()
         End If
     End Sub
@@ -200,7 +200,7 @@ Public Class LicenceManagerForm
 
     Private Sub btnSelectedLicence(ByVal sender As Object, ByVal e As EventArgs)
         Dim selItemsCount As Integer = lbLicence.SelectedItems.Count
-        btnDelete.Enabled = (selItemsCount = 1) AndAlso Not CType(lbLicence.SelectedItems(0).Tag, LicenseInfo).IsKeyValid
+        btnDelete.Enabled = (selItemsCount = 1) AndAlso Not CType(lbLicence.SelectedItems(0).Tag, LicenseInfo).IsRegistered
         btnView.Enabled = (selItemsCount = 1)
         btnApply.Enabled = lbLicence.Items.Count > 0
     End Sub
@@ -256,14 +256,14 @@ Public Class LicenceManagerForm
         If lbLicence.SelectedItems.Count > 0 Then
             Dim defaultDate As Date = New Date(1900, 1, 1)
             Dim lic As LicenseInfo = CType(lbLicence.SelectedItems(0).Tag, LicenseInfo)
-            Dim am As String = String.Format("АУ: {0}{1}", lic.RegistrarName, System.Environment.NewLine)
+            Dim am As String = String.Format("АУ: {0}{1}", lic.DisplayName, System.Environment.NewLine)
             ' A support date in year 1900 or earlier counts as never activated.
             Dim support As String = String.Format("Техподдержка: {0}{1}", _
-                                   IIf(lic.SupportKeyDate.Year <= defaultDate.Year, "не активирована", _
-                                       String.Format("{0} {1}", IIf(lic.IsSupportExpired, "ЗАКОНЧЕНА", "до"), lic.SupportKeyDate.Date.ToShortDateString)), _
+                                   IIf(lic.SupportDate.Year <= defaultDate.Year, "не активирована", _
+                                       String.Format("{0} {1}", IIf(lic.IsSupportExpired, "ЗАКОНЧЕНА", "до"), lic.SupportDate.Date.ToShortDateString)), _
                                    System.Environment.NewLine)
             ' A limit of zero or less is shown as unlimited.
-            Dim lmtd As String = String.Format("Количество предприятий: {0}", IIf(lic.MaxDeptors > 0, lic.MaxDeptors, "НЕОГРАНИЧЕНО"))
+            Dim lmtd As String = String.Format("Количество предприятий: {0}", IIf(lic.MaxDebtors > 0, lic.MaxDebtors, "НЕОГРАНИЧЕНО"))
 
 
             toolTipKeyInfo.SetToolTip(lbLicence, String.Format("{0}{1}{2}", am, support, lmtd))

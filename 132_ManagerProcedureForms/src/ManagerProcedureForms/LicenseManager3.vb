@@ -21,16 +21,14 @@ Partial Public Class LicenseManager3
     Private Shared cachedServerManagers As List(Of GARTARO.ServerLicense.Models.managers) = Nothing
 
     Public Shared Sub SetLicenseData(ByVal license As GARTARO.ServerLicense.Models.license_unpacked, ByVal contractNumber As String)
-        LicenseManager2.HasLicense = True
+        LicenseManager2.IsLicensed = True
         LicenseManager2.CurrentLicense = license
-        LicenseManager2.ContractNumber = contractNumber
-        ' CreditorClaims' licence code reads the same licence from its own LicenseManager2.
-        CreditorClaims.LicenseManager.ApplyLicense(license, contractNumber)
+        LicenseManager2.DefaultContractNumber = contractNumber
     End Sub
 
     Private Shared Function BuildManagerList() As List(Of GARTARO.ServerLicense.Models.managers)
         Dim result As New List(Of GARTARO.ServerLicense.Models.managers)
-        Dim localManagers As ArrayList = LicenseManager2.GetManagerList(False)
+        Dim localManagers As ArrayList = LicenseManager2.ListManagers(False)
         If localManagers.Count > 0 Then
             For Each info As LicenseInfo In localManagers
                 If info.IsExpired = False Then
@@ -68,7 +66,7 @@ Partial Public Class LicenseManager3
         Dim version As String = Application.ProductVersion
         Dim edition As String = WorkspaceState.ProductEdition
         Dim functions As New GARTARO.ServerLicense.SLFunctions(edition, version, contractNumber)
-        Dim snapshot As SystemInfo = LicenseManager2.CreateSnapshot(3)
+        Dim snapshot As CreditorClaims.SystemInfo = LicenseManager2.CreateSystemInfo(3)
         If withProcedures Then
             Dim managerList As List(Of GARTARO.ServerLicense.Models.managers) = BuildManagerProcedures(BuildManagerList())
             If manager IsNot Nothing Then
@@ -146,7 +144,7 @@ Partial Public Class LicenseManager3
             response.license_unpacked = license
             SetLicenseData(license, serverResponse.contract_number)
         Else
-            LicenseManager2.StatusText = serverResponse.error
+            LicenseManager2.Remark = serverResponse.error
             response.error = serverResponse.error
         End If
         Return response
@@ -175,7 +173,7 @@ Partial Public Class LicenseManager3
             End If
 
             If response.error IsNot Nothing Then
-                LicenseManager2.StatusText = response.error
+                LicenseManager2.Remark = response.error
                 result.error = response.error
                 LicenseManager.ClearLicenseFile()
                 Logger.InfoFormat("Сообщение с сервера лицензий: {0}", response.error)
@@ -220,7 +218,7 @@ Partial Public Class LicenseManager3
         Catch ex As Exception
             Logger.ErrorFormat("Ошибка обработки лицензии, используем временную")
             Logger.Error(ex.StackTrace)
-            LicenseManager2.IsActivated = True
+            LicenseManager2.IsRegistered = True
             Logger.Debug("Получение информации о лицензии из файла временной лицензии..")
             Return LoadTemporaryLicense(managerName)
         End Try
@@ -253,7 +251,7 @@ Partial Public Class LicenseManager3
     End Sub
 
     Public Shared Function HasSubscriptionDate() As Boolean
-        If LicenseManager2.HasLicense AndAlso Not String.IsNullOrEmpty(LicenseManager2.CurrentLicense.subscription_date_end) Then
+        If LicenseManager2.IsLicensed AndAlso Not String.IsNullOrEmpty(LicenseManager2.CurrentLicense.subscription_date_end) Then
             Return True
         End If
         Return False
@@ -282,7 +280,7 @@ Partial Public Class LicenseManager3
             Return Nothing
         End If
         LicenseManager3.SetLicenseData(tempLicensesData.license_unpacked, LicenseStore.LoadContract())
-        LicenseManager2.IsOnline = True
+        LicenseManager2.IsTrialChecked = True
         Dim response As New GARTARO.ServerLicense.Models.license_response With {
                         .license_unpacked = tempLicensesData.license_unpacked
                     }
@@ -457,7 +455,7 @@ Partial Public Class LicenseManager3
             LicenseManager.SaveLicense(response.license_envelope)
             Return True
         Else
-            LicenseManager2.StatusText = response.error
+            LicenseManager2.Remark = response.error
             Return False
         End If
     End Function
@@ -482,7 +480,7 @@ Partial Public Class LicenseManager3
     Private Shared Function LoadManagersFromServer() As List(Of GARTARO.ServerLicense.Models.managers)
         Dim managerList As New List(Of GARTARO.ServerLicense.Models.managers)
 
-        If Not Settings.VerifyingAccessLink("") OrElse GARTARO.ServerLicense.SLFunctions.licenseParams.useLicenseFromFile OrElse LicenseManager2.IsActivated Then
+        If Not Settings.VerifyingAccessLink("") OrElse GARTARO.ServerLicense.SLFunctions.licenseParams.useLicenseFromFile OrElse LicenseManager2.IsRegistered Then
             Try
                 Dim tempLicense As GARTARO.ServerLicense.Models.license_file = LicenseManager.ReadLicenseFile
                 If tempLicense IsNot Nothing AndAlso tempLicense.managers IsNot Nothing Then
@@ -503,7 +501,7 @@ Partial Public Class LicenseManager3
 
             Catch ex As Exception
                 Logger.ErrorFormat("Ошибка получения списка управляющих с сервера лицензий: {0}", ex.Message)
-                LicenseManager2.IsActivated = True
+                LicenseManager2.IsRegistered = True
                 Throw
             End Try
             Return managerList
@@ -580,7 +578,7 @@ Partial Public Class LicenseManager3
 
     ' Обновляем список управляющих
     Public Shared Function UpdateManagerLicenses(ByVal licenses As ArrayList, Optional ByVal removeExisting As Boolean = True) As ArrayList
-        If LicenseManager2.HasLicense = True Or managersNotLoaded Then
+        If LicenseManager2.IsLicensed = True Or managersNotLoaded Then
             Try
                 Dim serverManagers As List(Of GARTARO.ServerLicense.Models.managers) = LicenseManager3.ManagersFromServer
                 If serverManagers IsNot Nothing Then
@@ -601,12 +599,12 @@ Partial Public Class LicenseManager3
                             If removeExisting Then
                                 For Each existing As LicenseInfo In licenses
                                     If existing.ElrolorNumber IsNot Nothing Then
-                                        If existing.RegistrarName.Trim = serverManager.Name.Trim And existing.ElrolorNumber.Trim = serverManager.efrsb_id.Trim Then
+                                        If existing.DisplayName.Trim = serverManager.Name.Trim And existing.ElrolorNumber.Trim = serverManager.efrsb_id.Trim Then
                                             licenses.Remove(existing)
                                             Exit For
                                         End If
                                     Else
-                                        If existing.RegistrarName.Trim = serverManager.Name.Trim Then
+                                        If existing.DisplayName.Trim = serverManager.Name.Trim Then
                                             licenses.Remove(existing)
                                             Exit For
                                         End If
@@ -649,7 +647,7 @@ Partial Public Class LicenseManager3
     End Function
 
     Public Shared Function CreateManagerLicense(ByVal lastName As String, ByVal middleName As String, ByVal firstName As String, ByVal efrsbId As String) As LicenseInfo
-        If LicenseManager2.HasLicense Then
+        If LicenseManager2.IsLicensed Then
             Dim startDate As Date
             Dim techSupportDate As Date
             If LicenseManager2.CurrentLicense.trial_date_start <> Nothing Then
@@ -668,9 +666,9 @@ Partial Public Class LicenseManager3
 
             Dim managerLicense As LicenseInfo
             If terminalCount > 0 Then
-                managerLicense = New LicenseInfo(lastName, middleName, firstName, lastName & " " & firstName & " " & middleName, startDate, True, LicenseManager2.CurrentLicense.debtors_count, techSupportDate, terminalCount, efrsbId, LicenseManager2.ContractNumber)
+                managerLicense = New LicenseInfo(lastName, middleName, firstName, lastName & " " & firstName & " " & middleName, startDate, True, LicenseManager2.CurrentLicense.debtors_count, techSupportDate, terminalCount, efrsbId, LicenseManager2.DefaultContractNumber)
             Else
-                managerLicense = New LicenseInfo(lastName, middleName, firstName, lastName & " " & firstName & " " & middleName, startDate, True, LicenseManager2.CurrentLicense.debtors_count, techSupportDate, efrsbId, LicenseManager2.ContractNumber)
+                managerLicense = New LicenseInfo(lastName, middleName, firstName, lastName & " " & firstName & " " & middleName, startDate, True, LicenseManager2.CurrentLicense.debtors_count, techSupportDate, efrsbId, LicenseManager2.DefaultContractNumber)
             End If
             Return managerLicense
         End If
@@ -678,7 +676,7 @@ Partial Public Class LicenseManager3
     End Function
 
     Public Shared Function IsLicenseDateValid() As Boolean
-        If LicenseManager2.HasLicense Then
+        If LicenseManager2.IsLicensed Then
             If Settings.VerifyingAccessLink("") Then
                 If (GARTARO.ServerLicense.SLFunctions.GetCurrentDate() - DateTime.Now).Days <> 0 Then
                     Return False
@@ -692,7 +690,7 @@ Partial Public Class LicenseManager3
     End Function
 
     Public Shared Function IsManagerNameLicensed(ByVal lastName As String, ByVal middleName As String, ByVal firstName As String) As Boolean
-        If LicenseManager2.HasLicense Then
+        If LicenseManager2.IsLicensed Then
             If Not Settings.VerifyingAccessLink("") Or GARTARO.ServerLicense.SLFunctions.licenseParams.useLicenseFromFile Then
                 Return LicenseManager.HasManagerNamed(lastName.Trim & " " & firstName.Trim & " " & middleName.Trim)
             Else
@@ -805,7 +803,7 @@ Partial Public Class LicenseManager3
             LicenseManager.SaveLicense(response.license_envelope)
             Return True
         Else
-            LicenseManager2.StatusText = response.error
+            LicenseManager2.Remark = response.error
             Return False
         End If
     End Function
@@ -923,7 +921,7 @@ Partial Public Class LicenseManager3
 #Region "Проверка триальный ли аккаунт"
 
     Public Shared Function IsTrialManager() As Boolean
-        If LicenseManager2.HasLicense Then
+        If LicenseManager2.IsLicensed Then
             Return LicenseManager2.CurrentLicense.trial_manager
         End If
         Return False
@@ -934,7 +932,7 @@ Partial Public Class LicenseManager3
 #Region "Проверка наличия  триального периода"
 
     Public Shared Function IsTrialStarted() As Boolean
-        If LicenseManager2.HasLicense Then
+        If LicenseManager2.IsLicensed Then
             Return (LicenseManager2.CurrentLicense.trial_date_start IsNot Nothing)
         End If
         Return False

@@ -46,7 +46,7 @@ Namespace ManagerProcedureForms
 
         Public ReadOnly Property IsUseNewUpdateMethod As Boolean Implements ILivingWageBridge.IsUseNewUpdateMethod
             Get
-                Return BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber)
+                Return BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber)
             End Get
         End Property
 
@@ -85,7 +85,7 @@ Namespace ManagerProcedureForms
                 End If
                 ' Access holds if either the support date or the trial date has not yet passed.
                 Dim hasReglamentAccess As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now Or WorkspaceState.MaxTrialDate >= DateTime.Now
-                _livingWageInfo = New LivingWageInfo(WorkspaceState.CurrentManagerId, reglamentID, LicenseManager2.ContractNumber, WorkspaceState.ProductEdition, hasReglamentAccess)
+                _livingWageInfo = New LivingWageInfo(WorkspaceState.CurrentManagerId, reglamentID, LicenseManager2.DefaultContractNumber, WorkspaceState.ProductEdition, hasReglamentAccess)
                 Dim livingWageModel As SubLevelResponce = _livingWageInfo.GetLivingWageInfo(bankCardNums, WorkspaceState.CurrentManagerId)
                 ' Returns an empty string when the service returns nothing or any error occurs.
                 ' Errors are only logged.
@@ -110,7 +110,7 @@ Namespace ManagerProcedureForms
                     reglamentID = LicenseManager2.CurrentLicense.license_id
                 End If
                 Dim hasReglamentAccess As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now Or WorkspaceState.MaxTrialDate >= DateTime.Now
-                _livingWageInfo = New LivingWageInfo(WorkspaceState.CurrentManagerId, reglamentID, LicenseManager2.ContractNumber, WorkspaceState.ProductEdition, hasReglamentAccess)
+                _livingWageInfo = New LivingWageInfo(WorkspaceState.CurrentManagerId, reglamentID, LicenseManager2.DefaultContractNumber, WorkspaceState.ProductEdition, hasReglamentAccess)
                 Dim livingWageModel As SubLevelResponce = _livingWageInfo.GetLivingWageInfo(bankCardNums, WorkspaceState.CurrentManagerId)
                 If livingWageModel IsNot Nothing Then
                     result = livingWageModel.infant_sum
@@ -138,7 +138,7 @@ Namespace ManagerProcedureForms
             ' Throws when there is no current license. OpenEditRegionInDataMart catches that.
             Dim reglamentIdnew As String = LicenseManager2.CurrentLicense.license_id
 
-            Dim mail As String = LicenseManager2.ContractNumber
+            Dim mail As String = LicenseManager2.DefaultContractNumber
             Dim manager_data As Manager_for_auth = Nothing
 
             ' Manager identity is sent only outside the ProPlus edition. Otherwise Nothing is
@@ -206,7 +206,7 @@ Namespace ManagerProcedureForms
             If LicenseManager2.CurrentLicense IsNot Nothing Then
                 reglamentID = LicenseManager2.CurrentLicense.license_id
             End If
-            _livingWageInfo = New LivingWageInfo(WorkspaceState.CurrentManagerId, reglamentID, LicenseManager2.ContractNumber, WorkspaceState.ProductEdition, hasReglamentAccess)
+            _livingWageInfo = New LivingWageInfo(WorkspaceState.CurrentManagerId, reglamentID, LicenseManager2.DefaultContractNumber, WorkspaceState.ProductEdition, hasReglamentAccess)
             Dim livingWageModel = _livingWageInfo.GetLivingWageInfo(regionName, WorkspaceState.CurrentManagerId)
             If livingWageModel IsNot Nothing Then
                 If deptor.is_employable Then

@@ -305,7 +305,7 @@ Public Class LivingWageRepaymentBridge
 			End If
 		End If
 		Dim livingWageInfo = New OBVEVO.DataExchange.LivingWage.LivingWageInfo(WorkspaceState.CurrentManagerId, LicenseManager2.CurrentLicense.license_id,
-																										  LicenseManager2.ContractNumber, WorkspaceState.ProductEdition, isRegisterd)
+																										  LicenseManager2.DefaultContractNumber, WorkspaceState.ProductEdition, isRegisterd)
 		Dim result = livingWageInfo.GetLivingWageByRegions()
 		If result Is Nothing Then
 			' The credentials prompt is shown only when no data came back and the last request was

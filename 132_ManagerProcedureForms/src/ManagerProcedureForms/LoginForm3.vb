@@ -224,9 +224,9 @@ Namespace ManagerProcedureForms
 		Public Function ShowRegistrationDialog() As Boolean
 			Dim wa As New LicenceManagerForm
 			wa.ShowDialog()
-			' The result comes from LicenseManager2.HasLicense after the dialog closes, not from
+			' The result comes from LicenseManager2.IsLicensed after the dialog closes, not from
 			' the dialog's own result.
-			Return LicenseManager2.HasLicense
+			Return LicenseManager2.IsLicensed
 		End Function
 
 		Public Function CheckLicense() As Boolean
@@ -280,7 +280,7 @@ Namespace ManagerProcedureForms
 					End If
 
 					' Enterprise editions are not blocked by an invalid manager licence.
-					If LicenseManager2.HasLicense And Not LicenseManager3.IsManagerLicenseValid() And Not Common.g_IsEnterprise Then
+					If LicenseManager2.IsLicensed And Not LicenseManager3.IsManagerLicenseValid() And Not Common.g_IsEnterprise Then
 						Return False
 					End If
 
@@ -297,12 +297,12 @@ Namespace ManagerProcedureForms
 
 			' And evaluates both calls every time. The licence dialog is offered once, then the
 			' same pair is checked again, and a second failure returns False.
-			If Not LicenseManager2.RefreshAllManagers() And Not LicenseManager2.IsLicenseValid() Then
+			If Not LicenseManager2.ActivateAnyManager() And Not LicenseManager2.HasValidLicense() Then
 
 				Dim wb As New LicenceManagerForm
 				wb.ShowDialog()
 
-				If Not LicenseManager2.RefreshAllManagers() And Not LicenseManager2.IsLicenseValid() Then
+				If Not LicenseManager2.ActivateAnyManager() And Not LicenseManager2.HasValidLicense() Then
 					Return False
 				End If
 			End If
@@ -379,10 +379,10 @@ Namespace ManagerProcedureForms
 				Select Case Common.g_IsProPlus
 					Case True
 						Call OBVEVO.Data.BO.SystemBO.SetSystemTableValue("ISENTERPRISE", "TRUE")
-						Dim numOfManager As ArrayList = LicenseManager2.GetManagerList(True)
+						Dim numOfManager As ArrayList = LicenseManager2.ListManagers(True)
 						If numOfManager.Count > 0 Then
-							Launcher.CurrentLicense = CType(numOfManager(0), LicenseInfo)
-							If IsRegistrationValid(Launcher.CurrentLicense) = False Then Return
+							Launcher.Host = CType(numOfManager(0), LicenseInfo)
+							If IsRegistrationValid(Launcher.Host) = False Then Return
 						Else
 							OBVEVO.Common.Alert.Warning(Me, "Управляющий не найден в базе данных")
 							DialogResult = DialogResult.None
@@ -393,11 +393,11 @@ Namespace ManagerProcedureForms
 						If ob.Manager.Count > 0 Then
 							Try
 								Dim ms As OBVEVO.Data.ManagerDS.ManagerRow = ob.Manager(0)
-								Launcher.CurrentLicense = LicenseManager2.GetLicenseInfo(ms.lastname, ms.middlename, ms.firstname)
-								If IsRegistrationValid(Launcher.CurrentLicense) = False Then Return
+								Launcher.Host = LicenseManager2.GetManagerLicense(ms.lastname, ms.middlename, ms.firstname)
+								If IsRegistrationValid(Launcher.Host) = False Then Return
 							Catch e1 As RecordNotFoundException
 								FLog.Error("Error", e1)
-								If Not LicenseManager2.HasLicense Then
+								If Not LicenseManager2.IsLicensed Then
 									OBVEVO.Common.Alert.Warning(Me, "Данные об управляющем отсутствуют в ключе регистрации на этом компьютере." & vbCrLf & "Создайте запрос в Сервисный центр!")
 								Else
 									OBVEVO.Common.Alert.Warning(Me, "Неправильное имя пользователя или пароль.")
@@ -412,8 +412,8 @@ Namespace ManagerProcedureForms
 						End If
 
 						' Debtor checks run only when the licence limits the number of debtors.
-						If Launcher.CurrentLicense.MaxDeptors > 0 Then
-							If Not (CheckDeptorLimit(Launcher.CurrentLicense.MaxDeptors, ob.Manager(0).manager_id)) Then
+						If Launcher.Host.MaxDebtors > 0 Then
+							If Not (CheckDeptorLimit(Launcher.Host.MaxDebtors, ob.Manager(0).manager_id)) Then
 								DialogResult = DialogResult.None
 								Return
 							End If
@@ -474,10 +474,10 @@ Namespace ManagerProcedureForms
 
 				' Runs for both editions, after CurrentLicense is set. On failure the whole
 				' application exits, not just this form.
-				If Not (Me.IsCanWorkOnTerminal(Launcher.CurrentLicense)) Then
+				If Not (Me.IsCanWorkOnTerminal(Launcher.Host)) Then
 
 					' TerminalCount 0 means the licence allows no terminal copies at all.
-					If Launcher.CurrentLicense.TerminalCount = 0 Then
+					If Launcher.Host.TerminalCount = 0 Then
 						OBVEVO.Common.Alert.Warning(Nothing, "Условия регистрации при работе LORDATEC на терминальных серверах изменились, для получения нового ключа обратитесь в службу технической поддержки." & vbCrLf & "Приложение будет закрыто.")
 					Else
 						OBVEVO.Common.Alert.Warning(Nothing, "Количество запущенных копий LORDATEC превысило допустимое лицензией значение." & vbCrLf & "Приложение будет закрыто.")
@@ -541,7 +541,7 @@ Namespace ManagerProcedureForms
 
 		Private Function CanRunMaintenance() As Boolean
 
-			If Launcher.CurrentLicense IsNot Nothing AndAlso Not Launcher.CurrentLicense.IsSupportExpired AndAlso Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsExpired Then
+			If Launcher.Host IsNot Nothing AndAlso Not Launcher.Host.IsSupportExpired AndAlso Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsExpired Then
 				Return True
 			Else
 				Return False
@@ -598,9 +598,9 @@ Namespace ManagerProcedureForms
 			If ob.Manager.Count > 0 Then
 				Dim ms As OBVEVO.Data.ManagerDS.ManagerRow = ob.Manager(0)
 				FLog.InfoFormat("Manager: {0} {1} {2}", ms.lastname, ms.firstname, ms.middlename)
-				FLog.InfoFormat("RegisterInfo: {0} / {1} ", Launcher.CurrentLicense.ContractNumber, Launcher.CurrentLicense.ElrolorNumber)
+				FLog.InfoFormat("RegisterInfo: {0} / {1} ", Launcher.Host.ContractNumber, Launcher.Host.ElrolorNumber)
 				OptLog.InfoFormat("Manager: {0} {1} {2}", ms.lastname, ms.firstname, ms.middlename)
-				OptLog.InfoFormat("RegisterInfo: {0} / {1} ", Launcher.CurrentLicense.ContractNumber, Launcher.CurrentLicense.ElrolorNumber)
+				OptLog.InfoFormat("RegisterInfo: {0} / {1} ", Launcher.Host.ContractNumber, Launcher.Host.ElrolorNumber)
 			End If
 
 			FLog.InfoFormat("Version: {0}", Settings.Instance.PRODUCT_VERSION_FULL)
@@ -639,7 +639,7 @@ Namespace ManagerProcedureForms
 				Return False
 			ElseIf colMan.IsTrial Then
 				' Expired licences always fail. Non-trial, non-expired licences pass.
-				If (Not LicenseManager2.IsTrialPeriodOver()) Or (Not LicenseManager3.IsLicenseDateValid()) Then
+				If (Not LicenseManager2.IsTrialExpired()) Or (Not LicenseManager3.IsLicenseDateValid()) Then
 
 					OBVEVO.Common.Alert.Warning(Nothing, "Дата запуска программы не совпадает с требуемой.")
 					Return False

@@ -140,7 +140,7 @@ Namespace ManagerProcedureForms
 
         Private Function BuildDatamartAuthArgument() As String
             Dim license_id As String = LicenseManager2.CurrentLicense.license_id
-            Dim licenseKey As String = LicenseManager2.ContractNumber
+            Dim licenseKey As String = LicenseManager2.DefaultContractNumber
             Dim manager As gartaro.datamart.Client.Manager_for_auth = Nothing
             ' ProPlus passes no manager block. Other editions send the current manager's name,
             ' registry number and INN, which requires CurrentManagerId to resolve to a row;

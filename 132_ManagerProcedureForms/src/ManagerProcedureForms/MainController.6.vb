@@ -158,7 +158,7 @@ Partial Public Class MainController
             ' is.
             Dim strLicenseId As String = If(LicenseManager2.CurrentLicense IsNot Nothing, LicenseManager2.CurrentLicense.license_id, Nothing)
             ' Relevance is False for a trial license or for expired support.
-            Dim bolIsLicenseRelevant As Boolean = (Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired)
+            Dim bolIsLicenseRelevant As Boolean = (Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsSupportExpired)
 
             Using frmElrolorMessages As New GARTARO.Data.CS.FedresursMessages.FormsElrolorMessageProperties.FormElrolorMessages(DB.g_Connection, AMAState.ManProcId, strLicenseId, bolIsLicenseRelevant)
 

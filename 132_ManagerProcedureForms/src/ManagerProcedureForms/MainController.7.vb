@@ -387,7 +387,7 @@ Partial Public Class MainController
     Public Sub ShowNormativeBase()
         ' Non-trial licences get the notice and the document base. Trial licences see only the
         ' inactive support form, and no statistic is sent.
-        If Not Launcher.CurrentLicense.IsTrial Then
+        If Not Launcher.Host.IsTrial Then
             Alert.Info(AMAState.MainForm, "Внимание! Обновление нормативной базы прекращено в сентябре 2024 года.")
             Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
             HelpSystem.ShowHelp(1001)
@@ -453,7 +453,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowNormativeBaseOrHelp()
-        If Not Launcher.CurrentLicense.IsTrial Then
+        If Not Launcher.Host.IsTrial Then
             Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
             HelpSystem.ShowHelp(HelpNavigator.TableOfContents)
 

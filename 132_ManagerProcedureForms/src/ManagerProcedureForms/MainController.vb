@@ -228,7 +228,7 @@ Namespace ManagerProcedureForms
 					isEnabled = AMAState.IsProcedureSelected
 				Case "ActionLog"
 					' Enabled only while the licence sets no debtor limit (MaxDeptors 0).
-					isEnabled = Launcher.CurrentLicense.MaxDeptors = 0
+					isEnabled = Launcher.Host.MaxDebtors = 0
 				Case "ServiceElrolorReceivingDemand"
 					isEnabled = AMAState.IsDebtorProcedureSelected AndAlso IsAMA
 				Case "ServiceFedresursArbitralDecree"

@@ -610,7 +610,7 @@ Partial Public Class MainController
         End If
         Dim isExpired As Boolean = (CreditorClaims.WorkspaceState.MaxSupportDate >= DateTime.Now)
         Dim manProcID As Guid = AMAState.ManProcId
-        Dim formBankruptcyPetitionPhysical As New FormBankruptcyPetitionPhysical(manProcID, AddressOf PrintPetition.PrintPetition, AddressOf PrintPetition.OpenDocument, isExpired, AddressOf View.CallSupportPage, BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
+        Dim formBankruptcyPetitionPhysical As New FormBankruptcyPetitionPhysical(manProcID, AddressOf PrintPetition.PrintPetition, AddressOf PrintPetition.OpenDocument, isExpired, AddressOf View.CallSupportPage, BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
 
         ' The statistic is sent before the dialog opens, so it is counted even when the user
         ' cancels.
@@ -711,7 +711,7 @@ Partial Public Class MainController
             End If
             ' Any one of these three license states stops the launch and shows the
             ' inactive-support form instead.
-            If Launcher.CurrentLicense.IsSupportExpired OrElse Launcher.CurrentLicense.IsTrial OrElse Launcher.CurrentLicense.IsExpired Then
+            If Launcher.Host.IsSupportExpired OrElse Launcher.Host.IsTrial OrElse Launcher.Host.IsExpired Then
                 Dim supportForm As New InactiveSupportForm()
                 supportForm.ShowDialog(mainForm)
                 Exit Sub

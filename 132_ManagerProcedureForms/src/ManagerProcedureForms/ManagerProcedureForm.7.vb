@@ -147,7 +147,7 @@ Namespace ManagerProcedureForms
                         If resultSplit.Length > 2 Then
                             deptorRow.middle_name = resultSplit(2)
                         End If
-                        BO.DeptorBO.Update(deptorDs, BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
+                        BO.DeptorBO.Update(deptorDs, BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
                     End If
 
                     Me.FillTabsForMove(moveData)
@@ -186,7 +186,7 @@ Namespace ManagerProcedureForms
                         If resultSplit.Length > 2 Then
                             deptorRow.middle_name = resultSplit(2)
                         End If
-                        BO.DeptorBO.Update(deptorDs, BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
+                        BO.DeptorBO.Update(deptorDs, BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
                     End If
                     Me.MoveProcedure2(moveData)
                 End If
@@ -199,7 +199,7 @@ Namespace ManagerProcedureForms
                     Dim model As DebtorPhysicalModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(row.json)
                     model.deceased = True
                     row.json = JsonConvert.SerializeObject(model)
-                    BO.DeptorBO.Update(ds, BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
+                    BO.DeptorBO.Update(ds, BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
                 End If
 
             End If

@@ -1506,7 +1506,7 @@ Namespace ManagerProcedureForms
             ' name.
             Dim isTestAU As Boolean = CBool(IIf(ManagerBO.GetManagerName(ManagerProcedureBO.GetByManProcId(managerProcedureId).ManagerProcedure.FirstOrDefault.manager_id, False, Nothing, False, Nothing).Equals("Тестов Тест Тестович"), True, False))
 
-            If Launcher.CurrentLicense.IsTrial Then
+            If Launcher.Host.IsTrial Then
                 If isTestAU Then
                     Dim watermarkedPdfPath = ComBO.GeneratePdfWithWatermark(pdfFileName)
                     ' The watermarked copy replaces the original file. Deleting the temporary copy

@@ -1247,7 +1247,7 @@ Public Class ManagerReportPreviewForm2
         ' The watermark applies only under a trial license and when the procedure's manager has
         ' the fixed test name. The name lookup runs before the license check either way.
         Dim isTestManager As Boolean = CBool(IIf(ManagerBO.GetManagerName(ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure.FirstOrDefault().manager_id, False, Nothing, False, Nothing).Equals("Тестов Тест Тестович"), True, False))
-        If Launcher.CurrentLicense.IsTrial Then
+        If Launcher.Host.IsTrial Then
             If isTestManager Then
                 Dim watermarkedPath As String = ComBO.GeneratePdfWithWatermark(pdfPath)
                 ' The watermarked file replaces the original, then the temporary file is removed.

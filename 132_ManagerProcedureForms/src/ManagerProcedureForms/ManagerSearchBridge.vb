@@ -181,7 +181,7 @@ Namespace ManagerProcedureForms
 				Dim response As license_response = LicenseManager3.LoadLicense(manager, _model.email, _model.phone, "FormManagerSearch")
 
 				If response IsNot Nothing AndAlso response.license_unpacked IsNot Nothing Then
-					LicenseManager2.HasLicense = True
+					LicenseManager2.IsLicensed = True
 					LicenseManager2.CurrentLicense = response.license_unpacked
 
 					LicenseManager3.AddManagerToServerList(manager)
@@ -853,7 +853,7 @@ Namespace ManagerProcedureForms
 				' For a trial license only the trial database is downloaded, and no local record
 				' is created.
 				If license IsNot Nothing And license.license_unpacked IsNot Nothing Then
-					LicenseManager2.HasLicense = True
+					LicenseManager2.IsLicensed = True
 					LicenseManager2.CurrentLicense = license.license_unpacked
 
 					LicenseManager3.AddManagerToServerList(manager)
@@ -913,7 +913,7 @@ Namespace ManagerProcedureForms
 			Dim result As RaltContractRegResult = _raltApi.ContractRegConfirm(_idTrial)
 
 			If result.IsSuccess Then
-				LicenseManager2.ContractNumber = result.ContractNumber
+				LicenseManager2.DefaultContractNumber = result.ContractNumber
 				LicenseStore.SaveContract(result.ContractNumber)
 			End If
 

@@ -111,7 +111,7 @@ Public Class ManagerSearchForm2
 		Me.Close()
 
 		Me.DialogResult = DialogResult.Cancel
-		LicenseManager2.IsVerified = True
+		LicenseManager2.IsUpdateRequired = True
 
 		Dim activation As New ActivationDialog()
 		activation.ShowDialog()

@@ -161,7 +161,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Function GetContractNumber() As String Implements IModuleRsemBridge.GetContractNumber
-            Return Launcher.CurrentLicense.ContractNumber
+            Return Launcher.Host.ContractNumber
         End Function
     End Class
 

@@ -329,7 +329,7 @@ Public Class PacketRequestBridge
     ''' </summary>
     Public Function TryStartMIRENORUtil(archivePath As String, Optional progress As Action(Of String) = Nothing) As Boolean Implements IPacketRequestBridge.TryStartMIRENORUtil
         Dim isStarted = False
-        If Not (OBVEVO.Common.Common.g_IsLite OrElse Launcher.CurrentLicense.IsSupportExpired OrElse Launcher.CurrentLicense.IsTrial OrElse Launcher.CurrentLicense.IsExpired) Then
+        If Not (OBVEVO.Common.Common.g_IsLite OrElse Launcher.Host.IsSupportExpired OrElse Launcher.Host.IsTrial OrElse Launcher.Host.IsExpired) Then
             If progress IsNot Nothing Then
                 progress("Запуск утилиты подготовки писем для сервиса ""Отправка"" Почты России...")
             End If
@@ -1301,7 +1301,7 @@ Public Class PacketRequestBridge
     ''' Editing the debtor INN is blocked only for the Pro edition with a positive ProRetroStatus.
     ''' </summary>
     Public Function IsEnableToEditDebtorInn() As Boolean Implements IPacketRequestBridge.IsEnableToEditDebtorInn
-        If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
+        If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0 Then
             Return False
         Else
             Return True

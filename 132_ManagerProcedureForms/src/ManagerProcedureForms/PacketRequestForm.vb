@@ -1297,7 +1297,7 @@ Partial Public Class PacketRequestForm
             Dim debtorProp = JsonConvert.DeserializeObject(Of OBVEVO.Domain.Debtor.DebtorProps.DebtorPropsInfo)(reditorClaim)
             ' Under Pro with a pending license check, the page cannot change the debtor's last,
             ' first and middle names or INN. The stored values are put back before filling.
-            If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
+            If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0 Then
                 debtorProp.LastName = debtorLastName
                 debtorProp.FirstName = debtorFirtsName
                 debtorProp.MiddleName = debtorMiddleName
@@ -1306,18 +1306,18 @@ Partial Public Class PacketRequestForm
             DebtorPropsUtils.FillByDebtorInfo(debtorRow, debtorProp)
             ' FillByDebtorInfo may rebuild name and fullname, so they are restored after it under
             ' the same license condition.
-            If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
+            If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0 Then
                 debtorRow.name = debtorName
                 debtorRow.fullname = debtorFullName
             End If
             ' The row is saved before folders are renamed. If the rename fails, the handler below
             ' writes the old names back.
-            DeptorBO.Update(debtorDS, DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
+            DeptorBO.Update(debtorDS, DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
 
             currentName = $"{debtorRow.last_name.Trim} {debtorRow.first_name.Trim} {debtorRow.middle_name.Trim}"
             currentName = currentName.Trim()
 
-            If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
+            If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0 Then
                 'Проверка на ПРО-версию и на лицензию при сохранении должника
                 currentName = debtorRow.name
             End If
@@ -1716,7 +1716,7 @@ Partial Public Class PacketRequestForm
     Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPacketRequest.IsEnableToEditDebtorInn
         ' Same condition under which UpdateDebtorParameters keeps the stored INN, so the page and
         ' the save stay consistent.
-        If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then
+        If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0 Then
             Return False
         End If
         Return True

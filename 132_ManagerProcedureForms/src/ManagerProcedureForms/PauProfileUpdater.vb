@@ -39,7 +39,7 @@ Public Class PauProfileUpdater
                     revision = loaded_profile.Revision
                 End If
             End If
-            Dim contract_number As String = LicenseManager2.ContractNumber
+            Dim contract_number As String = LicenseManager2.DefaultContractNumber
             Dim amap_client As gartaro.valvinia.amap.Client = New gartaro.valvinia.amap.Client(OBVEVO.Common.Settings.Instance.AmapLink)
             Dim profile_from_server As gartaro.valvinia.amap.Профиль_LORDATEC = amap_client.Загрузить_свежий_профиль(revision, contract_number)
             ' A Nothing reply leaves both the cached file and the settings untouched.

@@ -216,11 +216,11 @@ Public Class PersonFinancialAnalysisForm
             If jsonFinanalizPerson("workerCategory") = 1 AndAlso DeptorRow.is_pensioner = False Then
                 DeptorRow.is_employable = False
                 DeptorRow.is_pensioner = True
-                BO.DeptorBO.Update(dsDeptor, BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
+                BO.DeptorBO.Update(dsDeptor, BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
             ElseIf jsonFinanalizPerson("workerCategory") = 2 AndAlso DeptorRow.is_employable = False Then
                 DeptorRow.is_employable = True
                 DeptorRow.is_pensioner = False
-                BO.DeptorBO.Update(dsDeptor, BO.DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
+                BO.DeptorBO.Update(dsDeptor, BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
             End If
 
             CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Datamart.DMStatisticSections.Финансовый_анализ, Nothing)

@@ -575,8 +575,8 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Private Function CheckDebtorLimit() As Boolean
 
-            If Launcher.CurrentLicense IsNot Nothing Then
-                Dim countProc As Integer = Launcher.CurrentLicense.MaxDeptors
+            If Launcher.Host IsNot Nothing Then
+                Dim countProc As Integer = Launcher.Host.MaxDebtors
 
                 If countProc > 0 Then
                     ' The count is taken for the form's manager, not for a manager chosen on the
@@ -1227,7 +1227,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Function IsTrial() As Boolean Implements IExternalCreateProcedure.IsTrial
-            Return Launcher.CurrentLicense.IsTrial
+            Return Launcher.Host.IsTrial
         End Function
 
         Public Function GetSearchOptions() As String Implements IExternalPassportProps.GetSearchOptions

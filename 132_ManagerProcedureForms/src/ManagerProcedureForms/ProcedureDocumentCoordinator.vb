@@ -170,7 +170,7 @@ Namespace ManagerProcedureForms
         _DocumentName = String.Empty
       End If
 
-      Dim docId As Guid = OBVEVO.Reports.BO.GenerationBO.GenerateDocument(generator.ActionID, generator.DocumentID, generator, Date.Now, generator.Params, renameOnGenerating, mUserId, String.Empty, Launcher.CurrentLicense.IsTrial, _DocumentName).Value
+      Dim docId As Guid = OBVEVO.Reports.BO.GenerationBO.GenerateDocument(generator.ActionID, generator.DocumentID, generator, Date.Now, generator.Params, renameOnGenerating, mUserId, String.Empty, Launcher.Host.IsTrial, _DocumentName).Value
 
       If loggedInMailOut AndAlso docId <> Guid.Empty AndAlso _mailOutInfo.Key <> Guid.Empty Then
         UpdateMailOutOriginalDocument(_mailOutInfo.Key, docId)
@@ -178,7 +178,7 @@ Namespace ManagerProcedureForms
 
       ' Nothing is opened when generation returns an empty id.
       If docId <> Guid.Empty Then
-        OBVEVO.Reports.BO.GenerationBO.OpenDocument(docId, Launcher.CurrentLicense.IsTrial, False, False, "", mUserId)
+        OBVEVO.Reports.BO.GenerationBO.OpenDocument(docId, Launcher.Host.IsTrial, False, False, "", mUserId)
       End If
     End Sub
 

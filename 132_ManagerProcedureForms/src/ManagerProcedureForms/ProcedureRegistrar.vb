@@ -142,7 +142,7 @@ Public Class ProcedureRegistrar
                     Dim exchangeSettings As New DataExchangeSettingsExtended
                     ' In trial mode the result is always SkipExchange, so no temporary procedure
                     ' is ever created.
-                    If Not Launcher.CurrentLicense.IsTrial Then
+                    If Not Launcher.Host.IsTrial Then
                         LogMessage(debtorShortName,
                                    "Открывается форма настроек обмена данных по регистрируемой процедуре")
                         exchangeSwitch = ShowDataExchangeSettings(procedureInfo, exchangeSettings)
@@ -489,7 +489,7 @@ Public Class ProcedureRegistrar
         transferSettings.AutomationEfrsbMessageInMeetingProps = False
         transferSettings.AutomationEfrsbMessageInManagerProcedureProps = False
         transferSettings.AutomationEfrsbMessageInMeetingProps = False
-        transferSettings.ContractNumber = Launcher.CurrentLicense.ContractNumber
+        transferSettings.ContractNumber = Launcher.Host.ContractNumber
 
         'Token
         transferSettings.Token = If(LicenseManager2.CurrentLicense IsNot Nothing, LicenseManager2.CurrentLicense.license_id, "")
@@ -569,7 +569,7 @@ Public Class ProcedureRegistrar
             For Each row As DeptorDS.DeptorRow In debtorData.Deptor
                 row.SetModified()
             Next
-            DeptorBO.Update(debtorData, DeptorBO.NeedUseNewMethod(Launcher.CurrentLicense.ContractNumber))
+            DeptorBO.Update(debtorData, DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
         End If
 
         Dim notifier As New ProcedureNotifier()

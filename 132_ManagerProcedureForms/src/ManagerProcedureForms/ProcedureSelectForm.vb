@@ -168,7 +168,7 @@ Partial Public Class ProcedureSelectForm
 
         ' With no current license, Nothing is passed to both loaders as the license id.
         f_licenseIdforDatamartLoad = LicenseManager2.CurrentLicense?.license_id
-        f_contractNumberForDatamartLoad = LicenseManager2.ContractNumber
+        f_contractNumberForDatamartLoad = LicenseManager2.DefaultContractNumber
 
         f_datamart_procedure_loader = New DatamartProcedureLoader(f_licenseIdforDatamartLoad, f_contractNumberForDatamartLoad, g_IsProPlus)
         f_elrolor_procedure_loader = New ElrolorProcedureLoader(f_licenseIdforDatamartLoad)
@@ -263,7 +263,7 @@ Partial Public Class ProcedureSelectForm
         Return JsonConvert.SerializeObject(New FormSettings2() With {
             .RegisterFromDatamart = Settings.Instance.ARegisterFromDatamart,
             .RegisterFromElrolor = Settings.Instance.ARegisterFromElrolor,
-            .IsTrial = Launcher.CurrentLicense.IsTrial
+            .IsTrial = Launcher.Host.IsTrial
         })
     End Function
 
@@ -363,8 +363,8 @@ Partial Public Class ProcedureSelectForm
     Private Function IsCanAdd(managerId As Guid) As Boolean
         ' No user, or a limit of 0 or less, means no limit. Example: limit 10 with 10 debtors of
         ' that manager gives False.
-        If Launcher.CurrentLicense IsNot Nothing AndAlso Launcher.CurrentLicense.MaxDeptors > 0 Then 'проверяем наличие лимита
-            If DeptorBO.GetByManagerId(managerId, True).Deptor.Count >= Launcher.CurrentLicense.MaxDeptors Then
+        If Launcher.Host IsNot Nothing AndAlso Launcher.Host.MaxDebtors > 0 Then 'проверяем наличие лимита
+            If DeptorBO.GetByManagerId(managerId, True).Deptor.Count >= Launcher.Host.MaxDebtors Then
                 Return False
             End If
         End If

@@ -32,7 +32,7 @@ Public Class PropertiesForm
 
         ' Only when the license state is 0 can an admin change the change-log option; otherwise it
         ' is always locked.
-        If Launcher.CurrentLicense.MaxDeptors = 0 Then
+        If Launcher.Host.MaxDebtors = 0 Then
             cbSaveLog.Enabled = WorkspaceState.IsAdmin
         Else
             cbSaveLog.Enabled = False

@@ -60,7 +60,7 @@ Partial Public Class RegisterExchangeProcedureForm
     End Function
 
     Public Function GetIsTrial() As Boolean Implements IExternalNewProcedureExchange.GetIsTrial
-        Return Launcher.CurrentLicense.IsTrial
+        Return Launcher.Host.IsTrial
     End Function
 
     Public Function GetManagerAcceptOffertsData() As String Implements IExternalNewProcedureExchange.GetManagerAcceptOffertsData

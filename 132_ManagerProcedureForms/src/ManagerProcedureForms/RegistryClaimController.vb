@@ -497,7 +497,7 @@ Namespace ManagerProcedureForms
                 CreditorClaimBO.Delete(AMAState.SelectedRows, True)
                 ' The deletion is logged only when ASaveLog is on and the license mode is 0.
                 If OBVEVO.Common.Settings.Instance.ASaveLog _
-                        AndAlso Launcher.CurrentLicense.MaxDeptors = 0 Then
+                        AndAlso Launcher.Host.MaxDebtors = 0 Then
                     LogDeleteClaim()
                 End If
                 DoCommand("Refresh")

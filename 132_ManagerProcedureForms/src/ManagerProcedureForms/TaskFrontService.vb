@@ -179,7 +179,7 @@ Public Class TaskFrontService
     ''' </summary>
     Public Function ShowBlockingMessageIfNeeded() As Boolean
         Dim parentForm As Form = НайтиРодительскуюФорму()
-        If Launcher.CurrentLicense.IsSupportExpired OrElse Launcher.CurrentLicense.IsTrial Then
+        If Launcher.Host.IsSupportExpired OrElse Launcher.Host.IsTrial Then
             Using supportForm As New InactiveSupportForm()
                 supportForm.ShowDialog(parentForm)
             End Using
@@ -280,7 +280,7 @@ Public Class TaskFrontService
         DataTransferSettings.ContentSyncPath = Nothing
         DataTransferSettings.Procedures = procedures
         DataTransferSettings.Token = license_id
-        DataTransferSettings.ContractNumber = LicenseManager2.ContractNumber
+        DataTransferSettings.ContractNumber = LicenseManager2.DefaultContractNumber
         DataTransferSettings.ProductEdition = WorkspaceState.ProductEdition
         DataTransferSettings.SendKmForBidding = False
         DataTransferSettings.IsSendDebtorsDebt = False

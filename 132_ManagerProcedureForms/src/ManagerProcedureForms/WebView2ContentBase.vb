@@ -99,7 +99,7 @@ Namespace ManagerProcedureForms
         ''' inactive-support page instead.
         ''' </summary>
         Private Sub ShowRetpInUI()
-            If Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired Then
+            If Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsSupportExpired Then
                 RedirectToRetpWebsite()
             Else
                 HandleInactiveSupport()

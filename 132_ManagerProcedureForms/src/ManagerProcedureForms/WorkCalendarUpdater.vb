@@ -25,7 +25,7 @@ Public Class WorkCalendarUpdater
             ' The license and contract are read inside the Try, so a failure here goes to the
             ' generic handler and is logged there.
             Dim license_id = LicenseManager2.CurrentLicense.license_id
-            Dim contractNumber = LicenseManager2.ContractNumber
+            Dim contractNumber = LicenseManager2.DefaultContractNumber
             Dim datamartServiceUrl = $"{OBVEVO.Common.Settings.Instance.DataMartLink}/api.php"
             Dim datamartClient As New gartaro.datamart.Client(datamartServiceUrl)
             Dim authHelper As New Interop.Datamart.DatamartAuthHelper(OBVEVO.Data.DB.g_Connection)

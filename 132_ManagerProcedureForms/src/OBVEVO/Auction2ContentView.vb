@@ -71,7 +71,7 @@ Public Class Auction2ContentView
     ''' both rerun this check, so license changes apply on the next refresh.
     ''' </summary>
     Private Sub NavigateToPageByConditions()
-        If Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired Then
+        If Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsSupportExpired Then
             NavigateToRetp()
         Else
             NavigateToInactiveSupportPage()
@@ -367,7 +367,7 @@ Public Class Auction2ContentView
     End Sub
 
     Public Function GetIsTrial() As Boolean Implements IAuctionRETPExternal.GetIsTrial
-        Return Launcher.CurrentLicense.IsTrial
+        Return Launcher.Host.IsTrial
     End Function
 
     Public Function GetInfoEmail() As String Implements IAuctionRETPExternal.GetInfoEmail

@@ -54,7 +54,7 @@ Namespace OBVEVO
             u2.Path = u.LocalPath
             Dim token = LicenseManager2.CurrentLicense?.license_id
             If token Is Nothing Then token = ""
-            AddQueryParam(u2, "license_number", LicenseManager2.ContractNumber)
+            AddQueryParam(u2, "license_number", LicenseManager2.DefaultContractNumber)
             AddQueryParam(u2, "token", token)
             AddQueryParam(u2, "version", AppInfo.ProductVersionFull)
             If u.IsDefaultPort Then

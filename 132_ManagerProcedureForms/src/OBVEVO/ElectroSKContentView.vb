@@ -60,7 +60,7 @@ Public Class ElectroSKContentView
     Private Sub NavigateToPageByConditions()
         ' The module opens only for a non-trial licence with active support; otherwise the
         ' inactive-support page is shown.
-        If Not Launcher.CurrentLicense.IsTrial AndAlso Not Launcher.CurrentLicense.IsSupportExpired Then
+        If Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsSupportExpired Then
             NavigateToModule()
         Else
             NavigateToInactiveSupportPage()
@@ -115,7 +115,7 @@ Public Class ElectroSKContentView
     End Sub
 
     Public Function GetIsTrial() As Boolean
-        Return Launcher.CurrentLicense.IsTrial
+        Return Launcher.Host.IsTrial
     End Function
 
     Public Function GetInfoEmail() As String

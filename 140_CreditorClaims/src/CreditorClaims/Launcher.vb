@@ -5,40 +5,14 @@ Imports OBVEVO.Data
 Namespace CreditorClaims
 
     ''' <summary>
-    ''' What the login form found at start: the licence of the manager who logged in (Host in this
-    ''' part's LicenseInfo, CurrentLicense in ManagerProcedureForms' copy; setting one sets both)
-    ''' and the screen size; and the steps the admin form takes on its way
-    ''' back to the login form.
+    ''' What the login form found at start: the licence of the manager who logged in and the screen
+    ''' size; and the steps the admin form takes on its way back to the login form.
     ''' </summary>
     Public Class Launcher
 
-        Private Shared _host As LicenseInfo
-        Private Shared _currentLicense As ManagerProcedureForms.LicenseInfo
-
+        Friend Shared Host As LicenseInfo
         Friend Shared IsSmallScreen As Boolean
         Friend Shared IsMediumScreen As Boolean
-
-        Friend Shared Property Host As LicenseInfo
-            Get
-                Return _host
-            End Get
-            Set(value As LicenseInfo)
-                _host = value
-                _currentLicense = If(value Is Nothing, Nothing, New ManagerProcedureForms.LicenseInfo(value.LastName, value.MiddleName, value.FirstName,
-                    value.DisplayName, value.KeyDate, value.IsRegistered, value.MaxDebtors, value.SupportDate, value.TerminalCount, value.ElrolorNumber, value.ContractNumber))
-            End Set
-        End Property
-
-        Friend Shared Property CurrentLicense As ManagerProcedureForms.LicenseInfo
-            Get
-                Return _currentLicense
-            End Get
-            Set(value As ManagerProcedureForms.LicenseInfo)
-                _currentLicense = value
-                _host = If(value Is Nothing, Nothing, New LicenseInfo(value.LastName, value.MiddleName, value.FirstName,
-                    value.RegistrarName, value.KeyDate, value.IsKeyValid, value.MaxDeptors, value.SupportKeyDate, value.TerminalCount, value.ElrolorNumber, value.ContractNumber))
-            End Set
-        End Property
 
         ''' <summary>Opens the database the settings name; False (with a warning) when it cannot be used.</summary>
         Friend Shared Function PrepareDatabase() As Boolean

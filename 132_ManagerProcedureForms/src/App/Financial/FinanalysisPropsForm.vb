@@ -546,7 +546,7 @@ Partial Public Class FinanalysisPropsForm
                     OBVEVO.Reports.BO.GenerationBO.GenerateFooter(Util.ConvertLongToGuid(341), _manprocId, _managerId, _procedureId, _deptorId, generator.SupportFolderName, False, Date.Now, False, False)
                 End If
                 Dim isTestManager As Boolean = CBool(IIf(OBVEVO.Data.BO.ManagerBO.GetManagerName(_managerId, False, Nothing, False, Nothing).Equals("Тестов Тест Тестович"), True, False))
-                GeneratorUtil.OpenWordDocument(generator.OutputWordDocument(), docCode, Launcher.CurrentLicense.IsTrial, isTestManager)
+                GeneratorUtil.OpenWordDocument(generator.OutputWordDocument(), docCode, Launcher.Host.IsTrial, isTestManager)
             End If
         Finally
             Me.Cursor = Windows.Forms.Cursors.Default

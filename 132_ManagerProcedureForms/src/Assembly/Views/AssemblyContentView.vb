@@ -763,7 +763,7 @@ Namespace Assembly.Views
         ''' </summary>
         Private Function GetAuth() As String
             Dim licenseId = LicenseManager2.CurrentLicense.license_id
-            Dim licenseKey = LicenseManager2.ContractNumber
+            Dim licenseKey = LicenseManager2.DefaultContractNumber
             Dim manager As gartaro.datamart.Client.Manager_for_auth = Nothing
             If Not Common.g_IsProPlus Then
                 Dim managerRow = ManagerBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId).Manager(0)
@@ -824,7 +824,7 @@ Namespace Assembly.Views
         Public Function CheckDatamartConnection() As String Implements IAssembly.CheckDatamartConnection
             '----> Насильно пробуем авторизоваться - т.к. мы могли за время сидения в открытом собрании потерять авторизацю
             Dim licenseId = LicenseManager2.CurrentLicense.license_id
-            Dim LicenseKey = LicenseManager2.ContractNumber
+            Dim LicenseKey = LicenseManager2.DefaultContractNumber
             Dim datamart As New gartaro.datamart.Client(Settings.Instance.DatamartAPILink)
             Return CStr(New DatamartAuthHelper(DB.g_Connection).TryAuthByToken(datamart, Global.CreditorClaims.WorkspaceState.CurrentManagerId, licenseId,
                                                                              LicenseKey,
@@ -836,7 +836,7 @@ Namespace Assembly.Views
             Dim res As New gartaro.datamart.Client.CreateAssemblyResponse
             Try
                 Dim licenseId = LicenseManager2.CurrentLicense.license_id
-                Dim LicenseKey = LicenseManager2.ContractNumber
+                Dim LicenseKey = LicenseManager2.DefaultContractNumber
 
                 '--- Насильно пробуем авторизоваться - т.к. мы могли за время сидения в назначении собрания потерять авторизацю
                 Dim datamart As New gartaro.datamart.Client(Settings.Instance.DatamartAPILink)
@@ -974,7 +974,7 @@ Namespace Assembly.Views
             Dim res As New gartaro.datamart.Client.DeleteAssemblyResponse
             Try
                 Dim licenseId = LicenseManager2.CurrentLicense.license_id
-                Dim LicenseKey = LicenseManager2.ContractNumber
+                Dim LicenseKey = LicenseManager2.DefaultContractNumber
 
                 '--- Пробуем авторизоваться - т.к. мы могли за время сидения в назначилки собрания потерять авторизацю
                 Dim datamart As New gartaro.datamart.Client($"{Settings.Instance.DataMartLink}/api.php")

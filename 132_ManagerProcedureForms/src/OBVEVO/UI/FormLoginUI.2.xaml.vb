@@ -30,7 +30,7 @@ Namespace OBVEVO.UI
         For Each user As GARTARO.Data.UserDS.UserRow In proUsers.User
           Dim manager = ManagerBO.GetById(user.manager_id)
           If manager.Manager.Count > 0 Then
-            If ManagerProcedureForms.LicenseManager2.ManagerExists(manager.Manager(0).lastname, manager.Manager(0).middlename, manager.Manager(0).firstname) = True Then
+            If CreditorClaims.LicenseManager2.ManagerExists(manager.Manager(0).lastname, manager.Manager(0).middlename, manager.Manager(0).firstname) = True Then
               logins.Add(user.login)
             End If
           End If

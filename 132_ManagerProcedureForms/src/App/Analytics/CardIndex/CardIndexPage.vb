@@ -9,7 +9,7 @@ Public Class CardIndexPage
 
     Sub New()
         MyBase.New()
-        Dim licenseId = ManagerProcedureForms.LicenseManager2.CurrentLicense.license_id
+        Dim licenseId = CreditorClaims.LicenseManager2.CurrentLicense.license_id
         ' The license id is sent as the token query parameter.
         Me.LinkSite = New Uri(String.Format("{0}/?token={1}", OBVEVO.Analytics.API.APIStorageLinks.GetLinkToLinkCardIndexV2(), licenseId))
         Me.ContentViewToolbar.Hide()

@@ -89,7 +89,7 @@ Public Class ProcedureImportPresenter
 
             ' A limit of 0 means unlimited. Otherwise the count must stay below the limit to allow
             ' one more debtor: with a limit of 5, 4 debtors gives True and 5 gives False.
-            Return Launcher.CurrentLicense.MaxDeptors = 0 OrElse debtors.Deptor.Count < Launcher.CurrentLicense.MaxDeptors
+            Return Launcher.Host.MaxDebtors = 0 OrElse debtors.Deptor.Count < Launcher.Host.MaxDebtors
 
         Catch ex As Exception
             _logger.Error("Произошла ошибка при получении кол-ва должников по АУ.", ex)

@@ -9,7 +9,7 @@ Public Class RequestHistoryPage
 
     Sub New()
         MyBase.New()
-        Dim licenseId = ManagerProcedureForms.LicenseManager2.CurrentLicense.license_id
+        Dim licenseId = CreditorClaims.LicenseManager2.CurrentLicense.license_id
         ' The URL always comes from GetLinkRequestHistory, with no auth check, and the license id
         ' is passed as token.
         Me.LinkSite = New Uri(String.Format("{0}/?token={1}", OBVEVO.Analytics.API.APIStorageLinks.GetLinkRequestHistory(), licenseId))

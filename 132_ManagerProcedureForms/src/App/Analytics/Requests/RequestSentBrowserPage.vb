@@ -11,7 +11,7 @@ Public Class RequestSentBrowserPage
 
     Public Sub New()
         MyBase.New()
-        Dim licenseId = ManagerProcedureForms.LicenseManager2.CurrentLicense.license_id
+        Dim licenseId = CreditorClaims.LicenseManager2.CurrentLicense.license_id
 
         'Если авторизован, то переходим в Личный кабинет
         If OBVEVO.Analytics.API.AnalyticsAPI.Instance.CheckAuth() Then
