@@ -172,7 +172,7 @@ Public Class LicenceManagerForm
         If lbLicence.SelectedItems.Count = 1 Then
             Cursor = Cursors.WaitCursor
             Try
-                Dim f As New KeyDetailsDialog(CType(lbLicence.SelectedItems(0).Tag, LicenseInfo))
+                Dim f As New LicenceInfoForm(CType(lbLicence.SelectedItems(0).Tag, LicenseInfo))
                 f.ShowDialog()
             Finally
                 Cursor = Cursors.Default
@@ -191,7 +191,7 @@ Public Class LicenceManagerForm
 
     Private Sub btnApply_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnApply.Click
         If lbLicence.SelectedItems.Count > 0 Then
-            Dim f As New ApplyKeyDialog(CType(lbLicence.SelectedItems(0).Tag, LicenseInfo))
+            Dim f As New ApplyKeyWizard(CType(lbLicence.SelectedItems(0).Tag, LicenseInfo))
             f.ShowDialog()
             FillList()
         End If
@@ -231,7 +231,7 @@ Public Class LicenceManagerForm
 
     Private Sub bttnSupportBind_Click(ByVal sender As Object, ByVal e As EventArgs) Handles bttnApplySupportKey.Click
         If lbLicence.SelectedItems.Count > 0 Then
-            Dim f As New SupportActivationDialog(CType(lbLicence.SelectedItems(0).Tag, LicenseInfo))
+            Dim f As New ApplySupportKeyWizard(CType(lbLicence.SelectedItems(0).Tag, LicenseInfo))
             f.ShowDialog()
             FillList()
         End If

@@ -121,7 +121,7 @@ Partial Public Class LicenseManager3
                     supportDialog.ShowDialog()
                     Environment.Exit(0)
                 Case GARTARO.ServerLicense.ErrorTypes.Types.SUBSCRIPTION_EXPIRED
-                    Dim errorDialog As New LicenseErrorDetailDialog
+                    Dim errorDialog As New SubscriptionExpiredForm
                     errorDialog.ShowDialog()
                     Environment.Exit(0)
             End Select

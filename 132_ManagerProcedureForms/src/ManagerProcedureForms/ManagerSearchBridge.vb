@@ -130,8 +130,8 @@ Namespace ManagerProcedureForms
 			If _needRedirect And _licenseInfo IsNot Nothing AndAlso (String.IsNullOrEmpty(LicenseManager2.CurrentLicense.trial_date_start) And BO.ManagerBO.GetManagersCount() > 1) Then
 				_form.Visible = False
 
-				Dim dialog As New ApplyKeyDialog(_licenseInfo)
-				dialog.Z(_form)
+				Dim dialog As New ApplyKeyWizard(_licenseInfo)
+				dialog.ShowCompletion(_form)
 				_needRedirect = False
 			End If
 		End Sub
@@ -365,8 +365,8 @@ Namespace ManagerProcedureForms
 			If _model IsNot Nothing Then
 				Me.closeForm()
 
-				Dim dialog As New ActivationDialog()
-				dialog.M1(_model.lastName.Trim(), _model.middleName.Trim(), _model.firstName.Trim(), _model.efrsb_numb.Trim())
+				Dim dialog As New RequestKeyWizard()
+				dialog.ShowPackageDialog(_model.lastName.Trim(), _model.middleName.Trim(), _model.firstName.Trim(), _model.efrsb_numb.Trim())
 				Return
 			End If
 			Alert.Warning(_form, "Ошибка на шаге регистрации, обратитесь в тех поддержку.")

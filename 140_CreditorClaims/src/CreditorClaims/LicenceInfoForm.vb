@@ -58,7 +58,7 @@ Public Class LicenceInfoForm
         txtLastName.Text = Me.licenseInfo.LastName
         txtMiddleName.Text = Me.licenseInfo.MiddleName
         txtFirstName.Text = Me.licenseInfo.FirstName
-        txtCustomerPackage.Text = LicenseKeys.BuildSignedRequest(LicenseManager2.AddManager(Me.licenseInfo.LastName, Me.licenseInfo.MiddleName, Me.licenseInfo.FirstName, Me.licenseInfo.ElrolorNumber, True))
+        txtCustomerPackage.Text = LicenseKeys.SerializeLicenseHolder(LicenseManager2.AddManager(Me.licenseInfo.LastName, Me.licenseInfo.MiddleName, Me.licenseInfo.FirstName, Me.licenseInfo.ElrolorNumber, True))
         ' Zero means no limit on enterprises.
         txtMaxDeptors.Text = IIf(Me.licenseInfo.MaxDebtors = 0, "НЕОГРАНИЧЕНО", Me.licenseInfo.MaxDebtors.ToString())
 

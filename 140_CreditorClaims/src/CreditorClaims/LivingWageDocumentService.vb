@@ -217,7 +217,7 @@ Public Class LivingWageDocumentService
 
 	Public Function GetLivingWagesByRegionDic() As IDictionary(Of String, SubLevelBase) Implements IMassiveRepaymentBridge.GetLivingWagesByRegionDic
 
-		Dim licenseEndDate = LicenseDB.GetLicenseEndDate()
+		Dim licenseEndDate = WorkspaceState.MaxTrialDate
 		' The licence counts as valid while either the tech-support end date or the licence end
 		' date has not yet passed.
 		Dim isAuthLicense = WorkspaceState.MaxSupportDate >= Date.Now Or licenseEndDate >= Date.Now

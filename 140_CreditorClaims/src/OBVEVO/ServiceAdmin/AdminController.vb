@@ -574,7 +574,7 @@ Namespace OBVEVO.ServiceAdmin
         End Sub
 
         Public Sub RunManagerKeys()
-            FormLicenceManager.ShowDialog(AdminState.AdminForm)
+            Call New CreditorClaims.LicenceManagerForm().ShowDialog(AdminState.AdminForm)
             DoRefresh()
         End Sub
 
