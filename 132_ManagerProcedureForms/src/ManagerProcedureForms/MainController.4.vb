@@ -557,11 +557,11 @@ Namespace ManagerProcedureForms
             ' The first entry lists all active procedures with the filter a_done=0 and empty ids.
             ' Each procedure entry gets a "shortname: debtor" label and a filter on its procedure
             ' and debtor ids.
-            AMAState.ActivityItems.Add(New LicenseRecord("Все активные процедуры…", CreditorClaims.WorkspaceState.CurrentManagerId, Guid.Empty, Guid.Empty, Guid.Empty, " a_done=0 "))
+            AMAState.ActivityItems.Add(New HardwareIdentifier("Все активные процедуры…", CreditorClaims.WorkspaceState.CurrentManagerId, Guid.Empty, Guid.Empty, Guid.Empty, " a_done=0 "))
             ' Closed procedures are excluded unless the show-closed setting is on.
             Dim mpds As ManagerProcedureDS = ManagerProcedureBO.GetByManagerIdWithOpenFilter(CreditorClaims.WorkspaceState.CurrentManagerId, Not Settings.Instance.AManagerProcedureShowClosed, Nothing)
             For Each mpRow As ManagerProcedureDS.ManagerProcedureRow In mpds.ManagerProcedure
-                AMAState.ActivityItems.Add(New LicenseRecord(String.Format("{1}: {0}", mpRow.d_name, mpRow.p_shortname), mpRow.manager_id, mpRow.deptor_id, mpRow.procedure_id, mpRow.manproc_id, String.Format(" procedure_id='{0}' and deptor_id='{1}' ", mpRow.procedure_id, mpRow.deptor_id)))
+                AMAState.ActivityItems.Add(New HardwareIdentifier(String.Format("{1}: {0}", mpRow.d_name, mpRow.p_shortname), mpRow.manager_id, mpRow.deptor_id, mpRow.procedure_id, mpRow.manproc_id, String.Format(" procedure_id='{0}' and deptor_id='{1}' ", mpRow.procedure_id, mpRow.deptor_id)))
             Next
             ' With no current activity item the debtor and procedure are cleared, so nothing stays
             ' selected from the previous list.

@@ -302,7 +302,7 @@ Namespace CreditorClaims
                 ' both ids wins.
                 For Each item In ActivityItems
                     With item
-                        If (.Identifiers.DebtorID = Me.DebtorID And .Identifiers.ProcedureID = Me.ProcedureID) Then
+                        If (.Identifiers.SecondGuid = Me.DebtorID And .Identifiers.ThirdGuid = Me.ProcedureID) Then
                             Return item
                         End If
                     End With

@@ -644,7 +644,7 @@ Namespace OBVEVO.ServiceAdmin
             sysProcess.StartMove()
             ' The progress form opens only while the move is still in Process. Otherwise only the
             ' refresh follows.
-            If sysProcess.ProcArgs.State = Sys.State.Process Then
+            If sysProcess.ProcArgs.State = Sys.State.StartProcess Then
                 Dim formProgress As New FormProgress("Перенос данных", sysProcess)
                 formProgress.ShowDialog()
                 formProgress.Dispose()
@@ -759,7 +759,7 @@ Namespace OBVEVO.ServiceAdmin
             ''' </summary>
             Public Sub StartMove()
                 Dim procThread As New Thread(AddressOf StartMoveThread)
-                ProcArgs.State = Sys.State.Process
+                ProcArgs.State = Sys.State.StartProcess
                 ProcArgs.Count = 100
                 procThread.Start()
             End Sub
@@ -788,7 +788,7 @@ Namespace OBVEVO.ServiceAdmin
                         Dim sizeMb As Integer = CInt(sizeS / (1024 * 1024))
                         Alert.Warning(Nothing, String.Format("Извините, но свободное место на диске отсутствует." & vbNewLine & _
                         "Для переноса данных необходимо {0}Мб, освободите место на диске {1}.", sizeMb.ToString, Path.GetPathRoot(m_defaultDB)))
-                        ProcArgs.State = Sys.State.CanceledStop
+                        ProcArgs.State = Sys.State.CancelProcess
                         Return
                     End If
 
@@ -862,7 +862,7 @@ Namespace OBVEVO.ServiceAdmin
                     ProcArgs.CanCanceled = False
                     ' A successful move and the lack-of-space exit both end in CanceledStop. Only
                     ' an exception yields CanceledError.
-                    ProcArgs.State = Sys.State.CanceledStop
+                    ProcArgs.State = Sys.State.CancelProcess
 
                 Catch ex As Exception
                     log.Error(ex)
@@ -870,7 +870,7 @@ Namespace OBVEVO.ServiceAdmin
 
                     Alert.Warning(Nothing, String.Format("Не удалось автоматически перенести данные." & vbNewLine & "Перенесите данные вручную из папки {0}," & vbNewLine & _
                     "а затем настройте в программе настроек пути до перемещенных данных.", Path.GetDirectoryName(Settings.Instance.ADBPath)))
-                    ProcArgs.State = Sys.State.CanceledError
+                    ProcArgs.State = Sys.State.ErrorProcess
                 End Try
             End Sub
 
