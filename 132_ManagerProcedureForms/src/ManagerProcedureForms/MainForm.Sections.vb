@@ -45,6 +45,11 @@ Partial Public Class MainController
         End If
     End Sub
 
+    ''' <summary>Runs on the worker: whether the internet answers through the proxy settings.</summary>
+    Private Sub VerifyAccessLink(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
+        e.Result = OBVEVO.Common.Settings.VerifyingAccessLink("")
+    End Sub
+
     Private Sub RefreshManagerMenu()
         With AMAState
             If Not .ContentView Is Nothing Then
