@@ -18,7 +18,7 @@ Namespace CreditorClaims
         Inherits BaseState
 
         Private m_SelectedRows As IList
-        Private m_CurrentRow As DataRow
+        Private m_CurrentRow As System.Data.DataRow
         Private m_CurrentIndex As Guid = Guid.Empty
         Private m_IsLoading As Boolean = True
         Private m_SearchColumn As String
@@ -81,11 +81,11 @@ Namespace CreditorClaims
             End Set
         End Property
 
-        Public Property CurrentRow() As DataRow
+        Public Property CurrentRow() As System.Data.DataRow
             Get
                 Return m_CurrentRow
             End Get
-            Set(ByVal Value As DataRow)
+            Set(ByVal Value As System.Data.DataRow)
                 ' The outgoing row must be read before the assignment below. It is published only
                 ' when its exact type is ViewDocumentsRow; subclasses and every other row type
                 ' clear LastCurrentRow2.
