@@ -330,7 +330,7 @@ Namespace ManagerProcedureForms
                     End If
                     ' The manager is treated as a test manager only on an exact full-name match.
                     Dim isTestManager As Boolean = CBool(IIf(ManagerBO.GetManagerName(_managerId, False, Nothing, False, Nothing).Equals("Тестов Тест Тестович"), True, False))
-                    GenerationBO.OpenDocument(CType(.Item(.CurrentRowIndex, 0), Guid), LicenseState.LicenseState.IsTrial, isTestManager, False, "", FolderId)
+                    GenerationBO.OpenDocument(CType(.Item(.CurrentRowIndex, 0), Guid), Launcher.Host.IsTrial, isTestManager, False, "", FolderId)
                     Dim controller As MainController = CType(AMABaseController.Instance, MainController)
                     controller.DoSendStatisticToDatamart(DMStatisticSections.ArchiveDocumentOpened, Nothing)
                     ' Buckets are 0–30, 31–180 and over 180 days. An unknown creation date gives 0
@@ -389,7 +389,7 @@ Namespace ManagerProcedureForms
             ' The permission check runs only under g_IsProPlus; otherwise the operation is always
             ' allowed.
             If g_IsProPlus Then
-                operationAvailable = PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, _projectGroup, CommonEmployer.Delete)
+                operationAvailable = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Delete)
             End If
             If Not operationAvailable Then
                 Alert.Warning(Me, PermissionChecker.NotEnoughAccessLevel())
@@ -421,7 +421,7 @@ Namespace ManagerProcedureForms
 
             Dim operationAvailable As Boolean = True
             If g_IsProPlus Then
-                operationAvailable = PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, _projectGroup, CommonEmployer.Update)
+                operationAvailable = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Update)
             End If
             If Not operationAvailable Then
                 Alert.Warning(Me, PermissionChecker.NotEnoughAccessLevel())
@@ -446,7 +446,7 @@ Namespace ManagerProcedureForms
         Private Sub CopyArchiveDocument()
             Dim operationAvailable As Boolean = True
             If g_IsProPlus Then
-                operationAvailable = PermissionChecker.IsOperationAvailable(AppSession.CurrentEmployer, _projectGroup, CommonEmployer.Create)
+                operationAvailable = PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, CommonEmployer.Create)
             End If
             If Not operationAvailable Then
                 Alert.Warning(Me, PermissionChecker.NotEnoughAccessLevel())

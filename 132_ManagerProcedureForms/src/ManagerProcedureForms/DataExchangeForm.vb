@@ -129,17 +129,17 @@ Namespace ManagerProcedureForms
 #Region "Support"
 
         Public Function GetSupportIsActive() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.GetSupportIsActive
-            WorkspaceState.CheckSupportDate()
+            WorkspaceState.InitializeLicense()
             Return WorkspaceState.MaxSupportDate.Date >= DateTime.Now.Date
         End Function
 
         Public Function GetIsTrial() As Boolean Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.GetIsTrial
-            Return LicenseInfo2.Current.IsTrial
+            Return Launcher.Host.IsTrial
         End Function
 
         Public Sub ShowActivateSupportForm() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.ShowActivateSupportForm
-            LicenseManager3.OpenRsitBuyPage()
-            WorkspaceState.CheckSupportDate()
+            LicenseManager3.OpenDordadorBuyPage()
+            WorkspaceState.InitializeLicense()
             WebBrowser.Navigate(PathHelper.DataExchangeHtmlPath)
             SetContextMenuItemForInputElement()
         End Sub
@@ -562,11 +562,11 @@ Namespace ManagerProcedureForms
             transferSettings.ContentSyncPath = dataExchangeSett.ContentSyncPath
             transferSettings.Procedures = proceduresListForTransferData
             transferSettings.Token = LicenseManager2.CurrentLicense.license_id
-            transferSettings.ContractNumber = LicenseManager2.ContractNumber
+            transferSettings.ContractNumber = LicenseManager2.DefaultContractNumber
             transferSettings.ProductEdition = WorkspaceState.ProductEdition
             transferSettings.SendKmForBidding = dataExchangeSett.SendKmForBidding
 
-            transferSettings.IsSendDebtorsDebt = Not LicenseInfo2.Current.IsTrial AndAlso Not LicenseInfo2.Current.IsSupportExpired AndAlso HasMimelioSubscription()
+            transferSettings.IsSendDebtorsDebt = Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsSupportExpired AndAlso HasMimelioSubscription()
             transferSettings.LoadControlPersons = dataExchangeSett.LoadControlPersons AndAlso HasMimelioSubscription()
 
             transferSettings.BackgroundTasksSettings = dataExchangeSett.BackgroundTasksSettings

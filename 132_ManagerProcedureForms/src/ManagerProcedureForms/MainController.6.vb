@@ -156,9 +156,9 @@ Partial Public Class MainController
             Dim dsDeptorRow As DeptorDS.DeptorRow = ds.Deptor(0)
             ' The license id stays Nothing when no license is loaded, and the form receives it as
             ' is.
-            Dim strLicenseId As String = If(LicenseManager2.License IsNot Nothing, LicenseManager2.License.license_id, Nothing)
+            Dim strLicenseId As String = If(LicenseManager2.CurrentLicense IsNot Nothing, LicenseManager2.CurrentLicense.license_id, Nothing)
             ' Relevance is False for a trial license or for expired support.
-            Dim bolIsLicenseRelevant As Boolean = (Not LicenseInfo2.Current.IsTrial AndAlso Not LicenseInfo2.Current.IsSupportExpired)
+            Dim bolIsLicenseRelevant As Boolean = (Not Launcher.Host.IsTrial AndAlso Not Launcher.Host.IsSupportExpired)
 
             Using frmElrolorMessages As New GARTARO.Data.CS.FedresursMessages.FormsElrolorMessageProperties.FormElrolorMessages(DB.g_Connection, AMAState.ManProcId, strLicenseId, bolIsLicenseRelevant)
 

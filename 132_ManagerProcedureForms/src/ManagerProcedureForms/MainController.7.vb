@@ -131,7 +131,7 @@ Partial Public Class MainController
         ' A read-only procedure stops the import. The warning state shows a notice and still
         ' allows the import.
         If procedureState = ValidationState.ReadOnlyState Then
-            FormProcedureReadonlyMessage.Show(AMAState.MainForm)
+            Call New ProcedureReadOnlyDialog().Show(AMAState.MainForm)
             Return
         ElseIf procedureState = ValidationState.WarningState Then
             Alert.Warning(AMAState.MainForm, Settings.Instance.ProcedureWarningOnlyMessage)
@@ -349,8 +349,8 @@ Partial Public Class MainController
                 ' application version equals the current one are dropped, the rest are sorted
                 ' newest first, and the newest is skipped. With 5.3, 5.2 and 5.1 left, 5.2 is
                 ' used. First throws when fewer than two releases remain after filtering.
-                _previewVersionRelease = (From rel In Global.CreditorClaims.WorkspaceState.nkr()
-                     Where rel.APPVersion.Version <> g_CurrentDBApplication?.Version
+                _previewVersionRelease = (From rel In Global.CreditorClaims.WorkspaceState.GetVersionReleases()
+                     Where rel.APPVersion.Version <> WorkspaceState.APPVersion?.Version
                      Order By rel.APPVersion.Version Descending, rel.DBVersion.Version Descending
                      Skip 1
                      ).First
@@ -387,10 +387,10 @@ Partial Public Class MainController
     Public Sub ShowNormativeBase()
         ' Non-trial licences get the notice and the document base. Trial licences see only the
         ' inactive support form, and no statistic is sent.
-        If Not LicenseState.LicenseState.IsTrial Then
+        If Not Launcher.Host.IsTrial Then
             Alert.Info(AMAState.MainForm, "Внимание! Обновление нормативной базы прекращено в сентябре 2024 года.")
             Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
-            HelpSystem.ShowDocBase(1001)
+            HelpSystem.ShowHelp(1001)
 
         Else
             Dim formNormativeBase = New InactiveSupportForm
@@ -436,7 +436,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowRegistryForm()
-        UpdateManager.b().StartUpdater(UpdateManager.b().UpdateFilePath, AMAState.MainForm)
+        UpdateManager.GetInstance().StartUpdater(UpdateManager.GetInstance().UpdateFilePath, AMAState.MainForm)
     End Sub
 
     Public Sub ShowReportSettings()
@@ -453,9 +453,9 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowNormativeBaseOrHelp()
-        If Not LicenseState.LicenseState.IsTrial Then
+        If Not Launcher.Host.IsTrial Then
             Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
-            HelpSystem.ShowDocBase(HelpNavigator.TableOfContents)
+            HelpSystem.ShowHelp(HelpNavigator.TableOfContents)
 
         Else
             Dim formNormativeBase = New InactiveSupportForm
@@ -626,7 +626,7 @@ Partial Public Class MainController
         Dim fp = New LoginForm3(True)
         fp.Show()
         GAppContext.Instance.MainForm = fp
-        AMAState.ftm = False
+        AMAState.IsInitialized = False
         AMAState.MainForm.Close()
     End Sub
 

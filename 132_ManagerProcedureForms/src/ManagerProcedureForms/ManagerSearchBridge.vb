@@ -130,8 +130,8 @@ Namespace ManagerProcedureForms
 			If _needRedirect And _licenseInfo IsNot Nothing AndAlso (String.IsNullOrEmpty(LicenseManager2.CurrentLicense.trial_date_start) And BO.ManagerBO.GetManagersCount() > 1) Then
 				_form.Visible = False
 
-				Dim dialog As New ApplyKeyDialog(_licenseInfo)
-				dialog.Z(_form)
+				Dim dialog As New ApplyKeyWizard(_licenseInfo)
+				dialog.ShowCompletion(_form)
 				_needRedirect = False
 			End If
 		End Sub
@@ -181,7 +181,7 @@ Namespace ManagerProcedureForms
 				Dim response As license_response = LicenseManager3.LoadLicense(manager, _model.email, _model.phone, "FormManagerSearch")
 
 				If response IsNot Nothing AndAlso response.license_unpacked IsNot Nothing Then
-					LicenseManager2.HasLicense = True
+					LicenseManager2.IsLicensed = True
 					LicenseManager2.CurrentLicense = response.license_unpacked
 
 					LicenseManager3.AddManagerToServerList(manager)
@@ -365,8 +365,8 @@ Namespace ManagerProcedureForms
 			If _model IsNot Nothing Then
 				Me.closeForm()
 
-				Dim dialog As New ActivationDialog()
-				dialog.M1(_model.lastName.Trim(), _model.middleName.Trim(), _model.firstName.Trim(), _model.efrsb_numb.Trim())
+				Dim dialog As New RequestKeyWizard()
+				dialog.ShowPackageDialog(_model.lastName.Trim(), _model.middleName.Trim(), _model.firstName.Trim(), _model.efrsb_numb.Trim())
 				Return
 			End If
 			Alert.Warning(_form, "Ошибка на шаге регистрации, обратитесь в тех поддержку.")
@@ -592,7 +592,7 @@ Namespace ManagerProcedureForms
 				_form.Visible = False
 				_form.Close()
 				_form.DialogResult = DialogResult.Cancel
-				WorkspaceState.nks()
+				WorkspaceState.InitializeLicense()
 				LicenseManager3.A(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
 			End If
 			Return _verifyConfirmCodeResult
@@ -853,7 +853,7 @@ Namespace ManagerProcedureForms
 				' For a trial license only the trial database is downloaded, and no local record
 				' is created.
 				If license IsNot Nothing And license.license_unpacked IsNot Nothing Then
-					LicenseManager2.HasLicense = True
+					LicenseManager2.IsLicensed = True
 					LicenseManager2.CurrentLicense = license.license_unpacked
 
 					LicenseManager3.AddManagerToServerList(manager)
@@ -913,7 +913,7 @@ Namespace ManagerProcedureForms
 			Dim result As RaltContractRegResult = _raltApi.ContractRegConfirm(_idTrial)
 
 			If result.IsSuccess Then
-				LicenseManager2.ContractNumber = result.ContractNumber
+				LicenseManager2.DefaultContractNumber = result.ContractNumber
 				LicenseStore.SaveContract(result.ContractNumber)
 			End If
 
@@ -1137,7 +1137,7 @@ Namespace ManagerProcedureForms
 #End Region
 
 		''' <summary>
-		''' On success, this does the same handover as verifyConfirmCode, but without WorkspaceState.nks.
+		''' On success, this does the same handover as verifyConfirmCode, but without WorkspaceState.InitializeLicense.
 		''' </summary>
 		Public Function transferWorkplace(ByVal code As String) As Boolean Implements IBridgeManagerSearch.transferWorkplace
 			Dim worker As New BackgroundWorker

@@ -105,8 +105,8 @@ Public Class ResultDocsBridge
     ''' Only dates are compared, so support stays active through the whole day of MaxSupportDate.
     ''' </summary>
     Public Function GetSupportIsActive() As Boolean Implements IRPAuthBridge.GetSupportIsActive
-        AppSession.nks()
-        Return AppSession.MaxSupportDate.Date >= Date.Now.Date
+        WorkspaceState.InitializeLicense()
+        Return WorkspaceState.MaxSupportDate.Date >= Date.Now.Date
     End Function
 
 
@@ -117,8 +117,8 @@ Public Class ResultDocsBridge
     End Function
 
     Public Sub ShowActivateSupportForm() Implements IRPAuthBridge.ShowActivateSupportForm
-        LicenseManager3.OpenRsitBuyPage()
-        AppSession.nks()
+        LicenseManager3.OpenDordadorBuyPage()
+        WorkspaceState.InitializeLicense()
     End Sub
 
 #End Region
