@@ -22,7 +22,7 @@ Public NotInheritable Class Alert
         Return MessageBox.Show(owner, message, caption, buttons, icon)
     End Function
 
-    Public Shared Sub Warning(owner As IWin32Window, message As String)
+    Public Shared Sub Warning(Optional owner As IWin32Window = Nothing, Optional message As String = Nothing)
         Show(owner, message, Nothing, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     End Sub
 
@@ -34,7 +34,7 @@ Public NotInheritable Class Alert
         Show(owner, message, Nothing, MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 
-    Public Shared Function YesNo(owner As IWin32Window, message As String) As Boolean
+    Public Shared Function YesNo(Optional owner As IWin32Window = Nothing, Optional message As String = Nothing) As Boolean
         Return Show(owner, message, Nothing, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes
     End Function
 

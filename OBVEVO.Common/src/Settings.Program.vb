@@ -396,13 +396,32 @@ Partial Public Class Settings
     End Property
 
     ''' <summary>True when the address answers; an empty address checks the analytics service.</summary>
-    Public Shared Function VerifyingAccessLink(link As String) As Boolean
+    Public Shared Function VerifyingAccessLink(Optional link As String = "") As Boolean
+        Return VerifyingAccessLink(link, Instance.Proxy)
+    End Function
+
+    ''' <summary>
+    ''' The same check through the proxy a settings form shows before it is saved (server, port,
+    ''' login and password as typed; no proxy when useProxy is off or the server empty).
+    ''' </summary>
+    Public Shared Function VerifyingAccessLink(useProxy As Boolean, server As String, port As String, login As String, password As String, Optional link As String = "") As Boolean
+        Dim proxy As IWebProxy = WebRequest.DefaultWebProxy
+        If useProxy AndAlso Not String.IsNullOrEmpty(server) Then
+            Dim portNumber As Integer
+            Dim manual = If(Integer.TryParse(port, portNumber), New WebProxy(server, portNumber), New WebProxy(server))
+            If Not String.IsNullOrEmpty(login) Then manual.Credentials = New NetworkCredential(login, password)
+            proxy = manual
+        End If
+        Return VerifyingAccessLink(link, proxy)
+    End Function
+
+    Private Shared Function VerifyingAccessLink(link As String, proxy As IWebProxy) As Boolean
         If String.IsNullOrEmpty(link) Then link = Instance.ALinkAnalytics
         Try
             Dim request = CType(WebRequest.Create(link), HttpWebRequest)
             request.Method = "HEAD"
             request.Timeout = 10000
-            request.Proxy = Instance.Proxy
+            request.Proxy = proxy
             Using response = request.GetResponse()
             End Using
             Return True

@@ -52,7 +52,7 @@ Namespace Validation
             End If
         End Sub
 
-        Public Overridable Sub MarkError(ctl As Control, message As String)
+        Public Overridable Sub MarkError(ctl As Control, Optional message As String = Nothing)
             _controls.Add(ctl)
             SetColor(ctl, False)
             _toolTip.SetToolTip(ctl, message)
@@ -104,7 +104,7 @@ Namespace Validation
         End Function
 
         ''' <summary>The queue box must show a queue.</summary>
-        Public Function ValidateRequiredCmbCurQueue(ctl As Control, minWidth As Integer, allowEmpty As Boolean) As Boolean
+        Public Function ValidateRequiredCmbCurQueue(ctl As Control, Optional minWidth As Integer = -1, Optional allowEmpty As Boolean = False) As Boolean
             If ctl.Text.Trim() = String.Empty Then
                 MarkError(ctl, "Нужно выбрать очередь")
                 Return False

@@ -48,6 +48,14 @@ namespace GARTARO.NameDeclension.Core.Decliner
         }
 
         /// <summary>
+        /// Склонение, сохранённое в базе под идентификатором; null, когда его нет (или склонятель без базы).
+        /// </summary>
+        public DeclensionFIOInfo GetDeclensionById(Guid declensionId)
+        {
+            return _nameDeclensionDAO?.GetById(declensionId);
+        }
+
+        /// <summary>
         /// Склонение ФИО, записанного одной строкой: фамилия, имя, затем отчество (всё остальное).
         /// </summary>
         internal DeclensionFIOInfo GetDeclensionByFullName(string fullName, bool isWomen)

@@ -36,5 +36,9 @@ namespace GARTARO.NameDeclension.Core.Interfaces
     /// </summary>
     public interface IKnowlendgePersonDecliner<T, TPadezh> : IPersonDecliner<T, TPadezh>
     {
+        /// <summary>
+        /// The declension stored under the id; null when there is none.
+        /// </summary>
+        T GetDeclensionById(Guid declensionId);
     }
 }

@@ -25,5 +25,13 @@ namespace GARTARO.NameDeclension.Core.MorpherDeclension
         {
             return GetFIOToPadezh(string.Join(" ", new[] { lastName, firstName, middleName }.Where(x => !string.IsNullOrWhiteSpace(x))), padezh, isFemale);
         }
+
+        /// <summary>
+        /// Фамилия в нужном падеже (склоняется как ФИО из одной фамилии).
+        /// </summary>
+        public static string GetLastNameToPadezh(string lastName, Padezh padezh, bool isFemale)
+        {
+            return GetFIOToPadezh(lastName, padezh, isFemale);
+        }
     }
 }

@@ -1058,7 +1058,7 @@ Partial Public Class MailOutPropsForm
     End Function
 
     Private Function GetStrEvent2(ByVal typeReq As String, ByVal fIO As String) As String
-        Return String.Format("получено {0} от {1}", typeReq, StringUtils.GetTextToPadezh(fIO, Padezh.Vinitel_padezh))
+        Return String.Format("получено {0} от {1}", typeReq, GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(fIO, Padezh.Accusative))
     End Function
 
     Private Function GetStrEvent3(ByVal typeReq As String, ByVal fIO As String) As String
@@ -1117,7 +1117,7 @@ Partial Public Class MailOutPropsForm
                             Dim mailFrom = ContactBO.GetById(mailin.contact_id, Nothing, Nothing)
                             If mailFrom.Contact.Count > 0 Then
                                 ' Contacts of type ContactTypeFL get the sender passed through
-                                ' GetTextToPadezh with Padezh.Vinitel_padezh. Other contact types
+                                ' GetTextToPadezh with Padezh.Accusative. Other contact types
                                 ' get the name as stored.
                                 If mailFrom.Contact(0).type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
                                     text = GetStrEvent2(docName, sender)

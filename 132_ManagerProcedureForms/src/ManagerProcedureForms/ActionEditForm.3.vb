@@ -127,7 +127,7 @@ Partial Public Class ActionEditForm
                         ' the suffix also holds "name" plus the suffix. Swapping the branches
                         ' would write the plain name into the declined field.
                         If tp.IndexOf("rpname" & __name) > -1 Then
-                            row.Item(5) = StringUtils.GetTextToPadezh(id.FullName, 1)
+                            row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(id.FullName, 1)
                         ElseIf tp.IndexOf("name" & __name) > -1 Then
                             row.Item(5) = id.FullName
                         ElseIf tp.IndexOf("address" & __name) > -1 Then
@@ -260,14 +260,14 @@ Partial Public Class ActionEditForm
                                 ' is addressed to its head: "Руководителю" followed by the
                                 ' declined name.
                                 If contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
-                                    row.Item(5) = StringUtils.GetTextToPadezh(docName, 3)
+                                    row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(docName, 3)
                                 Else
-                                    row.Item(5) = "Руководителю " + StringUtils.GetTextToPadezh(docName, 1)
+                                    row.Item(5) = "Руководителю " + GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(docName, 1)
                                 End If
 
                             ElseIf tp.IndexOf("rpname" & __name) > -1 Then
                                 docName = ContactBO.GetFullName(contact)
-                                row.Item(5) = StringUtils.GetTextToPadezh(docName, 1)
+                                row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(docName, 1)
                             ElseIf tp.IndexOf("name" & __name) > -1 Then 'если уже есть  и rpname (т.е. для любого падежа нормально сработает)
                                 If contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
                                     docName = ContactBO.GetFullName(contact)
@@ -476,20 +476,20 @@ Partial Public Class ActionEditForm
                                     ' therefore also runs for non-person names, and its result is
                                     ' discarded.
                                     row.Item(5) = CStr(IIf(b_fio, _
-                                                      ExclusionWordsName.GetFIOToPadezh(docName, Declension.Padezh.tv, b_female_fio), _
-                                                      StringUtils.GetTextToPadezh(docName, Declension.Padezh.tv)))
+                                                      ExclusionWordsName.GetFIOToPadezh(docName, OBVEVO.Domain.Declension.Padezh.Ablative, b_female_fio), _
+                                                      GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(docName, OBVEVO.Domain.Declension.Padezh.Ablative)))
                                 ElseIf tp.IndexOf("name_r_p" & __name) > -1 Then
                                     row.Item(5) = CStr(IIf(b_fio, _
-                                                      ExclusionWordsName.GetFIOToPadezh(docName, Declension.Padezh.rp, b_female_fio), _
-                                                      StringUtils.GetTextToPadezh(docName, Declension.Padezh.rp)))
+                                                      ExclusionWordsName.GetFIOToPadezh(docName, OBVEVO.Domain.Declension.Padezh.Genitive, b_female_fio), _
+                                                      GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(docName, OBVEVO.Domain.Declension.Padezh.Genitive)))
                                 ElseIf tp.IndexOf("name_dat_p" & __name) > -1 Then
                                     row.Item(5) = CStr(IIf(b_fio, _
-                                                      ExclusionWordsName.GetFIOToPadezh(docName, Declension.Padezh.dp, b_female_fio), _
-                                                      StringUtils.GetTextToPadezh(docName, Declension.Padezh.dp)))
+                                                      ExclusionWordsName.GetFIOToPadezh(docName, OBVEVO.Domain.Declension.Padezh.Dative, b_female_fio), _
+                                                      GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(docName, OBVEVO.Domain.Declension.Padezh.Dative)))
                                 ElseIf tp.IndexOf("name_v_p" & __name) > -1 Then
                                     row.Item(5) = CStr(IIf(b_fio, _
-                                                      ExclusionWordsName.GetFIOToPadezh(docName, Declension.Padezh.vp, b_female_fio), _
-                                                      StringUtils.GetTextToPadezh(docName, Declension.Padezh.vp)))
+                                                      ExclusionWordsName.GetFIOToPadezh(docName, OBVEVO.Domain.Declension.Padezh.Accusative, b_female_fio), _
+                                                      GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(docName, OBVEVO.Domain.Declension.Padezh.Accusative)))
                                 Else
                                     row.Item(5) = docName
                                 End If
@@ -542,11 +542,11 @@ Partial Public Class ActionEditForm
                                 ' The base reason is written first, and the case variants replace
                                 ' it with the declined text.
                                 If tp.IndexOf("document_reason_r_p" & __name) > -1 Then
-                                    row.Item(5) = StringUtils.GetTextToPadezh(dd.debt_document_reason, Declension.Padezh.rp)
+                                    row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dd.debt_document_reason, OBVEVO.Domain.Declension.Padezh.Genitive)
                                 ElseIf tp.IndexOf("document_reason_dat_p" & __name) > -1 Then
-                                    row.Item(5) = StringUtils.GetTextToPadezh(dd.debt_document_reason, Declension.Padezh.dp)
+                                    row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dd.debt_document_reason, OBVEVO.Domain.Declension.Padezh.Dative)
                                 ElseIf tp.IndexOf("document_reason_tv_p" & __name) > -1 Then
-                                    row.Item(5) = StringUtils.GetTextToPadezh(dd.debt_document_reason, Declension.Padezh.tv)
+                                    row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dd.debt_document_reason, OBVEVO.Domain.Declension.Padezh.Ablative)
                                 End If
                             End If
                         ElseIf tp.IndexOf("number_reason" & __name) > -1 Then
@@ -610,11 +610,11 @@ Partial Public Class ActionEditForm
 
                                 If tp.IndexOf("collection_case_court_tvor" & __name) > -1 Then
                                     If Not х.CourtTitle.Equals(String.Empty) Then
-                                        row.Item(5) = StringUtils.GetTextToPadezh(х.CourtTitle, Declension.Padezh.tv)
+                                        row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(х.CourtTitle, OBVEVO.Domain.Declension.Padezh.Ablative)
                                     End If
                                 ElseIf tp.IndexOf("collection_case_court_rod" & __name) > -1 Then
                                     If Not х.CourtTitle.Equals(String.Empty) Then
-                                        row.Item(5) = StringUtils.GetTextToPadezh(х.CourtTitle, Declension.Padezh.rp)
+                                        row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(х.CourtTitle, OBVEVO.Domain.Declension.Padezh.Genitive)
                                     End If
                                 End If
 
@@ -651,11 +651,11 @@ Partial Public Class ActionEditForm
 
                                     If __r_padezh Then
                                         If Not String.IsNullOrEmpty(debt_executive_documents.NameOfTheBailiff) Then
-                                            row.Item(5) = ExclusionWordsName.GetFIOToPadezh(debt_executive_documents.NameOfTheBailiff, Declension.Padezh.rp, b_female_fio)
+                                            row.Item(5) = ExclusionWordsName.GetFIOToPadezh(debt_executive_documents.NameOfTheBailiff, OBVEVO.Domain.Declension.Padezh.Genitive, b_female_fio)
                                         End If
                                     ElseIf __d_padezh Then
                                         If Not String.IsNullOrEmpty(debt_executive_documents.NameOfTheBailiff) Then
-                                            row.Item(5) = ExclusionWordsName.GetFIOToPadezh(debt_executive_documents.NameOfTheBailiff, Declension.Padezh.dp, b_female_fio)
+                                            row.Item(5) = ExclusionWordsName.GetFIOToPadezh(debt_executive_documents.NameOfTheBailiff, OBVEVO.Domain.Declension.Padezh.Dative, b_female_fio)
                                         End If
                                     End If
                                 End If
@@ -976,13 +976,13 @@ Partial Public Class ActionEditForm
                 ' IIf evaluates both arguments, so the declension call runs even when the
                 ' counterparty is not a person. Only person names end up declined; others are used
                 ' as written.
-                fio = IIf(isFio, ExclusionWordsName.GetFIOToPadezh(currentDeal.Контрагент.Наименование, Declension.Padezh.tv, female), currentDeal.Контрагент.Наименование)
+                fio = IIf(isFio, ExclusionWordsName.GetFIOToPadezh(currentDeal.Контрагент.Наименование, OBVEVO.Domain.Declension.Padezh.Ablative, female), currentDeal.Контрагент.Наименование)
                 entryPurchaseAgreement.AppendFormat("<name_tp>" & fio & "</name_tp>\r\n")
 
-                fio = IIf(isFio, ExclusionWordsName.GetFIOToPadezh(currentDeal.Контрагент.Наименование, Declension.Padezh.rp, female), currentDeal.Контрагент.Наименование)
+                fio = IIf(isFio, ExclusionWordsName.GetFIOToPadezh(currentDeal.Контрагент.Наименование, OBVEVO.Domain.Declension.Padezh.Genitive, female), currentDeal.Контрагент.Наименование)
                 entryPurchaseAgreement.AppendFormat("<name_rp>" & fio & "</name_rp>\r\n")
 
-                fio = IIf(isFio, ExclusionWordsName.GetFIOToPadezh(currentDeal.Контрагент.Наименование, Declension.Padezh.dp, female), currentDeal.Контрагент.Наименование)
+                fio = IIf(isFio, ExclusionWordsName.GetFIOToPadezh(currentDeal.Контрагент.Наименование, OBVEVO.Domain.Declension.Padezh.Dative, female), currentDeal.Контрагент.Наименование)
                 entryPurchaseAgreement.AppendFormat("<name_dp>" & fio & "</name_dp>\r\n")
 
                 If Not String.IsNullOrEmpty(currentDeal.Договор.Название) Then

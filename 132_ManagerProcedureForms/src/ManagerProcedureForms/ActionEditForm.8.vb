@@ -50,7 +50,7 @@ Partial Public Class ActionEditForm
 					' A key containing "name_tv_p" plus the suffix puts the name in the dative
 					' case.
 					If CStr(dr(2)).ToLower().IndexOf("name_tv_p" + strNum) > -1 Then
-						name = StringUtils.GetTextToPadezh(name, Padezh.DAT)
+						name = DeclensionUtils.GetTextToPadezh(name, Padezh.Dative)
 					End If
 
 					address = deptorDebitor.DeptorsDebt(0).DebitorAddress
@@ -104,10 +104,10 @@ Partial Public Class ActionEditForm
 			должникМуск = CInt(должник.РодЧисло) <> 0
 		End If
 
-		' Only full names are declined, into Padezh.POS here and Padezh.VIN below, and должникМуск
+		' Only full names are declined, into Padezh.Dative here and Padezh.Accusative below, and должникМуск
 		' is passed as the gender flag.
-		Dim ShortNameDat As String = CStr(IIf(должникЭтоФИО, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.POS, должникМуск), deal.Контрагент.Наименование))
-		Dim ShortNameVin As String = CStr(IIf(должникЭтоФИО, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.VIN, должникМуск), deal.Контрагент.Наименование))
+		Dim ShortNameDat As String = CStr(IIf(должникЭтоФИО, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Dative, должникМуск), deal.Контрагент.Наименование))
+		Dim ShortNameVin As String = CStr(IIf(должникЭтоФИО, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Accusative, должникМуск), deal.Контрагент.Наименование))
 
 		For Each iSpend As Исполнение In deal.Исполнение
 			i += 1

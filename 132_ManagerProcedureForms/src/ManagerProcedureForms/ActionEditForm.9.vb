@@ -248,7 +248,7 @@ Namespace ManagerProcedureForms
                             If resultOfCheck Then
                                 prow.value = SelectedMailOut.sender
                             Else
-                                prow.value = StringUtils.GetTextToPadezh(SelectedMailOut.sender, Padezh.Dat)
+                                prow.value = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(SelectedMailOut.sender, Padezh.Dative)
                             End If
                         End If
                         If prow.dataname = "data_from_request.request" Then

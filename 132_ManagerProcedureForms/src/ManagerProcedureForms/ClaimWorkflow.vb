@@ -100,7 +100,7 @@ Namespace ManagerProcedureForms
                 Dim isBuilder As Boolean = DeptorBO.IsBuilder(procedures.ManagerProcedure(0).deptor_id, Nothing)
 
                 For Each cred As CreditorRegistryDS.CreditorClaimRow In credReg.CreditorClaim
-                    cred._queueString = StringUtils.CreditorQueueName2(cred._queue, cred._part, isBuilder, Padezh.Imenitelny)
+                    cred._queueString = StringUtils.CreditorQueueName2(cred._queue, cred._part, isBuilder, Padezh.Nominative)
                 Next
             End If
 

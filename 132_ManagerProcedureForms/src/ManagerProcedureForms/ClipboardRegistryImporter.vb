@@ -252,7 +252,7 @@ Namespace ManagerProcedureForms
             Dim procedure As ManagerProcedureDS.ManagerProcedureRow = managerProcedureDS.ManagerProcedure(0)
             ' The contact's last name is put in the genitive case. When that yields an empty
             ' string, the full name is used instead.
-            Dim padezhContact As String = OBVEVO.Common.StringUtils.GetTextToPadezh(contactRow.lastname, OBVEVO.Domain.Declension.Padezh.Родительный)
+            Dim padezhContact As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactRow.lastname, OBVEVO.Domain.Declension.Padezh.Genitive)
 
             If padezhContact = String.Empty Then
                 padezhContact = contactRow.ContactFullName

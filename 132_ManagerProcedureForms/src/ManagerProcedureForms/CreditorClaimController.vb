@@ -411,7 +411,7 @@ Public Class CreditorClaimController
     ' Types are matched exactly, so a subclass of a listed row type is not logged.
     If dataRowType Is GetType(CreditorClaimRow) Then
 
-      action_comment = action_comment & "требования " & StringUtils.CreditorQueueName2(CByte(row("_queue")), CByte(row("_part")), False, Padezh.Roditelny)
+      action_comment = action_comment & "требования " & StringUtils.CreditorQueueName2(CByte(row("_queue")), CByte(row("_part")), False, Padezh.Genitive)
 
       If Not row.IsNull("claim_date") Then
         clmName = String.Format("Требование кредитора {0}, дата возникновения: {1}, размер: {2}", row("_name"), row("claim_date").ToShortDateString, row("claim_sum"))

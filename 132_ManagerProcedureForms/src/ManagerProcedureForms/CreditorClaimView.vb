@@ -302,7 +302,7 @@ Public Class CreditorClaimView
             Dim first As CreditorRegistryDS.CreditorClaimRow = cur_query_rows.First()
             ' Every row in the group shares _queueString, so the first row gives the queue and
             ' part.
-            Dim queueName = StringUtils.CreditorQueueName2(first._queue, first._part, False, Padezh.IMENIT)
+            Dim queueName = StringUtils.CreditorQueueName2(first._queue, first._part, False, Padezh.Nominative)
             Dim current_date As Date = Date.Today
             Dim sum As Decimal = 0
             Dim sum_paid As Decimal = 0

@@ -511,7 +511,7 @@ Partial Public Class CreditorsNotificationForm
                             ' with one of the listed legal-form prefixes.
                             If CurrentAmaState.DebtorName = name Then
                                 If name.StartsWith("ИП ") OrElse name.StartsWith("ООО ") OrElse name.StartsWith("ПАО ") Then
-                                    envelopeData.ToName = StringUtils.GetTextToPadezh(name, Padezh.Dative)
+                                    envelopeData.ToName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(name, Padezh.Dative)
                                 Else
                                     Dim custDeclensionInfo = OBVEVO.Data.BO.DebtorDeclension.GetNameDeclension(deptor, Nothing, Nothing)
                                     envelopeData.ToName = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(custDeclensionInfo, Padezh.Dative)
@@ -530,7 +530,7 @@ Partial Public Class CreditorsNotificationForm
                                 Next
 
                                 If Not isNot_rodDet_logic Then
-                                    envelopeData.ToName = StringUtils.GetTextToPadezh(name, Padezh.Dative)
+                                    envelopeData.ToName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(name, Padezh.Dative)
                                 End If
                             End If
                         End If

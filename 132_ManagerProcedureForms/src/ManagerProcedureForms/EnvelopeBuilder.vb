@@ -71,7 +71,7 @@ Module EnvelopeBuilder
             ' Only the debtor part is declined. The manager name in brackets is always nominative,
             ' built from the raw last, first and middle name fields.
             Return (
-               If(isPhisical, DeclensionUtils.GetFullName(debtorFio, declensionCase), StringUtils.GetTextToPadezh(deptorName, declensionCase))
+               If(isPhisical, DeclensionUtils.GetFullName(debtorFio, declensionCase), DeclensionUtils.GetTextToPadezh(deptorName, declensionCase))
             ).ToString & " (" & managerRow.lastname & " " & managerRow.firstname & " " & managerRow.middlename & ")"
          Case Settings.EnvelopeFromEnum.PARTOPROC
             ' PARTOPROC takes the full manager title and declines it. PROCOPART asks for the short
@@ -80,7 +80,7 @@ Module EnvelopeBuilder
             If relationName Is Nothing Then
                Return deptorName & " " & ManagerBO.GetManagerName(managerGuid, False, Nothing, False, Nothing)
             Else
-               Return StringUtils.GetTextToPadezh(relationName, declensionCase) & " " &
+               Return DeclensionUtils.GetTextToPadezh(relationName, declensionCase) & " " &
                       IIf(isPhisical, DeclensionUtils.GetShortName(debtorFio, declensionCase), deptorName).ToString &
                       " " & ManagerBO.GetManagerName(managerGuid, True, Nothing, True, Nothing)
             End If

@@ -324,10 +324,10 @@ Public Class FinancialReportGenerator
             manProcRow.AppointFoundationText = "решением"
         Else
             If (mpRow.beginFoundation = 2 AndAlso mpRow.appointFoundation = True) Then
-                manProcRow.AppointFoundationText = "постановлением " + StringUtils.GetTextToPadezh(mpRow.begin_foundation_court, Padezh.Ro)
+                manProcRow.AppointFoundationText = "постановлением " + GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(mpRow.begin_foundation_court, Padezh.Genitive)
             Else
                 If (mpRow.appointFoundation = 2) Then
-                    manProcRow.AppointFoundationText = "постановлением " + StringUtils.GetTextToPadezh(mpRow.appoint_foundation_court, Padezh.Ro)
+                    manProcRow.AppointFoundationText = "постановлением " + GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(mpRow.appoint_foundation_court, Padezh.Genitive)
                 Else
                     manProcRow.AppointFoundationText = "определением "
                 End If
@@ -407,7 +407,7 @@ Public Class FinancialReportGenerator
             debtorInfo.PostIndex = If(debtor.Ispost_indexNull, "", debtor.post_index)
             debtorInfo.PreviousFioList = If(debtor.Isprevious_fio_listNull, "",
                         PreviousFIOFormulation.GetFormulationEnd(debtor, True))
-            debtorInfo.PreviousFioListGenitive = If(debtor.Isprevious_fio_listNull, "", PreviousFIOFormulation.GetFormulationEndToPadezh(debtor, Padezh.Ro))
+            debtorInfo.PreviousFioListGenitive = If(debtor.Isprevious_fio_listNull, "", PreviousFIOFormulation.GetFormulationEndToPadezh(debtor, Padezh.Genitive))
 
             '##############################
             '#####bname Physicaly##########

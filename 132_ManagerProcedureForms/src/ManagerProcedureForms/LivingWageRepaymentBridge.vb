@@ -417,7 +417,7 @@ Public Class LivingWageRepaymentBridge
 					.Dative = BO.ManagerBO.GetSroNameToPadezh(sroName, Padezh.Dative),
 					.Accusative = BO.ManagerBO.GetSroNameToPadezh(sroName, Padezh.Accusative),
 					.Ablative = BO.ManagerBO.GetSroNameToPadezh(sroName, Padezh.Ablative),
-					.Prepositional = BO.ManagerBO.GetSroNameToPadezh(sroName, Padezh.Prepositional)
+					.Prepositional = BO.ManagerBO.GetSroNameToPadezh(sroName, Padezh.PrepositionalNoPreposition)
 			}
 		Return result
 	End Function

@@ -410,7 +410,7 @@ Partial Public Class ManagerProcedureForm
 
         ' The surname is put in the nominative case. If that yields an empty string, the full
         ' contact name is used.
-        _Lastname = Common.StringUtils.GetTextToPadezh(cdsTemp.Contact.Item(0).lastname, Domain.Declension.Padezh.Imenitelniy)
+        _Lastname = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(cdsTemp.Contact.Item(0).lastname, Domain.Declension.Padezh.Nominative)
         If _Lastname = String.Empty Then _Lastname = cdsTemp.Contact.Item(0).ContactFullName
         ' A court definition in either foundation gives the "Определение" wording. A decision is
         ' checked only on the manager-assignment foundation. Any other case leaves reason unset.

@@ -398,14 +398,14 @@ Namespace ManagerProcedureForms
               If incM.include_report() = True Then
                 Dim sIsf As String
                 If pack.Istype_requestNull Then
-                  sIsf = StringUtils.GetTextToPadezh(incM.sender, Padezh.Roditelniy)
+                  sIsf = DeclensionUtils.GetTextToPadezh(incM.sender, Padezh.Genitive)
                 ElseIf CInt(pack.type_request) = 13 Then
 
                   Dim debtRow As DeptorDS.DeptorRow = DeptorBO.GetById(proc.deptor_id).Deptor(0)
                   If DeptorBO.IsPhysical(debtRow) Then
-                    sIsf = DeclensionUtils.GetFullName(DebtorDeclension.GetNameDeclension(debtRow, Nothing, Nothing), Padezh.Roditelniy)
+                    sIsf = DeclensionUtils.GetFullName(DebtorDeclension.GetNameDeclension(debtRow, Nothing, Nothing), Padezh.Genitive)
                   Else
-                    sIsf = StringUtils.GetTextToPadezh(debtRow.fullname, Padezh.Roditelniy)
+                    sIsf = DeclensionUtils.GetTextToPadezh(debtRow.fullname, Padezh.Genitive)
                   End If
                 ElseIf CInt(pack.type_request) = 11 Then
                   Dim debtRow As DeptorDS.DeptorRow = DeptorBO.GetById(proc.deptor_id).Deptor(0)
@@ -414,10 +414,10 @@ Namespace ManagerProcedureForms
                   If Not strMN.Equals(String.Empty) Then
                     ' The manager's name is added in the genitive case. The gender flag passed in
                     ' is taken from the Morpher analysis of that same name.
-                    sIsf &= ", " & GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(strMN, Padezh.Roditelniy, CInt(New Slepov.Russian.Morpher.Склонятель().Проанализировать(strMN).РодЧисло) <> 0)
+                    sIsf &= ", " & GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(strMN, Padezh.Genitive, CInt(New Slepov.Russian.Morpher.Склонятель().Проанализировать(strMN).РодЧисло) <> 0)
                   End If
                 Else
-                  sIsf = StringUtils.GetTextToPadezh(incM.sender, Padezh.Roditelniy)
+                  sIsf = DeclensionUtils.GetTextToPadezh(incM.sender, Padezh.Genitive)
                 End If
 
                 If incM.Isreceipt_dateNull Then

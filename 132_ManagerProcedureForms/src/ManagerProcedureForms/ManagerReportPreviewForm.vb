@@ -901,7 +901,7 @@ Namespace ManagerProcedureForms
                                                 ' The court name is put into the genitive case from
                                                 ' the contact's last name. With no contact, the
                                                 ' field keeps whatever the converted model holds.
-                                                rpModel.Суд_родительный = StringUtils.GetTextToPadezh([contact].lastname, Padezh.Родительный)
+                                                rpModel.Суд_родительный = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh([contact].lastname, Padezh.Genitive)
                                             End If
                                             senderStr = JsonConvert.SerializeObject(rpModel)
                                         Else

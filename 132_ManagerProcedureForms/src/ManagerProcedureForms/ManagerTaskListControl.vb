@@ -129,7 +129,7 @@ Namespace ManagerProcedureForms
                                 Dim sb As New StringBuilder
                                 sb.Append(OBVEVO.Interop.Elrolor.CreateFoundation(managerRow, mpRow, deptorRow, DeptorBO.IsPhysical(deptorRow), DBCommon.GetProcedureType(mpRow.procedure_id, Nothing)))
                                 sb.Append(vbNewLine).Append(vbNewLine)
-                                Dim d_debtor As String = DeclensionUtils.GetFullName(fioInfo, Padezh.Imen)
+                                Dim d_debtor As String = DeclensionUtils.GetFullName(fioInfo, Padezh.Nominative)
                                 sb.AppendFormat("Настоящим сообщаю, что на основании проведенной проверки наличия признаков фиктивного и преднамеренного банкротства должника – {0} были сделаны следующие выводы:", d_debtor)
                                 sb.Append(vbNewLine).AppendFormat("- об отсутствии признаков преднамеренного банкротства {0};", d_debtor)
                                 ' With neither declarant id nor name recorded, the text states no

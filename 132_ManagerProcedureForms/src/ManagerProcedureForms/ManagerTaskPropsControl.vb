@@ -83,21 +83,21 @@ Namespace ManagerProcedureForms
         ''' the quoted part is appended as is. A straight quote is checked before «.
         ''' </summary>
         Public Function GetSroNameToPadezh(text As String) As String Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.GetSroNameToPadezh
-            Dim padezhValue As OBVEVO.Domain.Declension.Padezh = OBVEVO.Domain.Declension.Padezh.Именительный
+            Dim padezhValue As OBVEVO.Domain.Declension.Padezh = OBVEVO.Domain.Declension.Padezh.Nominative
             Dim temp As String = String.Empty
             If text.StartsWith("Ассоциация") OrElse text.StartsWith("Союз") Then
                 If text.IndexOf(""""c) > -1 OrElse text.IndexOf("«") > -1 OrElse text.IndexOf("»") > -1 Then
                     If text.IndexOf(""""c) > -1 Then
-                        temp = StringUtils.GetTextToPadezh(text.Substring(0, text.IndexOf(""""c)), padezhValue)
+                        temp = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(text.Substring(0, text.IndexOf(""""c)), padezhValue)
                         temp &= text.Substring(text.IndexOf(""""c))
                     ElseIf text.IndexOf("«") > -1 Then
 
-                        temp = StringUtils.GetTextToPadezh(text.Substring(0, text.IndexOf("«")), padezhValue)
+                        temp = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(text.Substring(0, text.IndexOf("«")), padezhValue)
                         temp &= text.Substring(text.IndexOf("«"))
 
                     End If
                 Else
-                    temp = StringUtils.GetTextToPadezh(text, padezhValue)
+                    temp = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(text, padezhValue)
                 End If
             Else
                 temp = text
@@ -664,9 +664,9 @@ Namespace ManagerProcedureForms
 
             Select Case typeRequest
                 Case 17
-                    r = String.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты интеллектуальной деятельности в {0}", StringUtils.GetTextToPadezh(sroName, OBVEVO.Domain.Declension.Padezh.Предложный))
+                    r = String.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты интеллектуальной деятельности в {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(sroName, OBVEVO.Domain.Declension.Padezh.PrepositionalNoPreposition))
                 Case 3
-                    r = String.Format("Направлен запрос в {0} о наличии денежных средств на счете", StringUtils.GetTextToPadezh(sroName, OBVEVO.Domain.Declension.Padezh.Предложный))
+                    r = String.Format("Направлен запрос в {0} о наличии денежных средств на счете", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(sroName, OBVEVO.Domain.Declension.Padezh.PrepositionalNoPreposition))
                 Case 11
                     ' The wording for the debtor's head depends on the procedure type; any
                     ' procedure other than these two gets the generic sentence with the name
@@ -676,7 +676,7 @@ Namespace ManagerProcedureForms
                     ElseIf _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
                         r = "Направлен запрос руководителю должника с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу бухгалтерской и иной документации должника, печатей, штампов, материальных и иных ценностей конкурсному управляющему на основании абз. 2 п. 2 ст. 126 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ."
                     Else
-                        r = String.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", StringUtils.GetTextToPadezh(sroName, OBVEVO.Domain.Declension.Padezh.Нет))
+                        r = String.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(sroName, OBVEVO.Domain.Declension.Padezh.Nominative))
                     End If
                 Case 13
                     If _procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
@@ -1185,8 +1185,8 @@ Namespace ManagerProcedureForms
                                     If name.StartsWith("ИП ") OrElse name.StartsWith("ООО ") OrElse name.StartsWith("ПАО ") Then
                                         f = False
                                     End If
-                                    data.ToName = CStr(IIf(f, Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(name, OBVEVO.Domain.Declension.Padezh.Дательный, r),
-                                    StringUtils.GetTextToPadezh(name, OBVEVO.Domain.Declension.Padezh.Дательный)))
+                                    data.ToName = CStr(IIf(f, Global.GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(name, OBVEVO.Domain.Declension.Padezh.Dative, r),
+                                    GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(name, OBVEVO.Domain.Declension.Padezh.Dative)))
                                 End If
                             End If
                         Else

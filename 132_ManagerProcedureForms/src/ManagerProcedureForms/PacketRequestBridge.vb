@@ -797,7 +797,7 @@ Public Class PacketRequestBridge
                         End If
                     Next
                     If Not isExclusion Then
-                        envelope.ToName = StringUtils.GetTextToPadezh(recipientName, Padezh.Dative)
+                        envelope.ToName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(recipientName, Padezh.Dative)
                     End If
                 End If
                 If Not String.IsNullOrEmpty(organization.Address) Then
@@ -904,7 +904,7 @@ Public Class PacketRequestBridge
         sroDeclension.Dative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Dative)
         sroDeclension.Accusative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Accusative)
         sroDeclension.Ablative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Ablative)
-        sroDeclension.Prepositional = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Prepositional)
+        sroDeclension.Prepositional = ManagerBO.GetSroNameToPadezh(sroName, Padezh.PrepositionalNoPreposition)
         Return sroDeclension
     End Function
 

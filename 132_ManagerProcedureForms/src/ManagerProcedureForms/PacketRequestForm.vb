@@ -1017,10 +1017,10 @@ Partial Public Class PacketRequestForm
                             ' prefixes.
                             If SessionState.DebtorName = value Then
                                 If value.StartsWith("ИП ") OrElse value.StartsWith("ООО ") OrElse value.StartsWith("ПАО ") Then
-                                    data.ToName = StringUtils.GetTextToPadezh(value, Padezh.Дательный)
+                                    data.ToName = DeclensionUtils.GetTextToPadezh(value, Padezh.Dative)
                                 Else
                                     Dim nameDeclension = DebtorDeclension.GetNameDeclension(debtorRow, Nothing, Nothing)
-                                    data.ToName = DeclensionUtils.GetFullName(nameDeclension, Padezh.Дательный)
+                                    data.ToName = DeclensionUtils.GetFullName(nameDeclension, Padezh.Dative)
                                 End If
                             Else
                                 ' The first exclusion whose nominative the name starts with wins.
@@ -1033,7 +1033,7 @@ Partial Public Class PacketRequestForm
                                     End If
                                 Next
                                 If falind = False Then
-                                    data.ToName = StringUtils.GetTextToPadezh(value, Padezh.Дательный)
+                                    data.ToName = DeclensionUtils.GetTextToPadezh(value, Padezh.Dative)
                                 End If
                             End If
                         End If
@@ -1248,7 +1248,7 @@ Partial Public Class PacketRequestForm
 
     Public Function GetSroNameToPadezh(sonDoc As String) As String Implements IExternalPacketRequest.GetSroNameToPadezh
         ' The target case is the nominative.
-        Dim targetCase = Padezh.Именительный
+        Dim targetCase = Padezh.Nominative
         Dim res As String = String.Empty
         ' Only names starting with "Ассоциация" or "Союз" are declined. A double quote is looked
         ' for before «.
@@ -1258,14 +1258,14 @@ Partial Public Class PacketRequestForm
                     ' Only the text before the first quote is declined, and the quoted title is
                     ' kept as written. For example, Союз "Альфа" declines "Союз " and appends
                     ' "Альфа" in its quotes.
-                    res = StringUtils.GetTextToPadezh(sonDoc.Substring(0, sonDoc.IndexOf(""""c)), targetCase)
+                    res = DeclensionUtils.GetTextToPadezh(sonDoc.Substring(0, sonDoc.IndexOf(""""c)), targetCase)
                     res += sonDoc.Substring(sonDoc.IndexOf(""""c))
                 ElseIf sonDoc.IndexOf("«") > -1 Then
-                    res = StringUtils.GetTextToPadezh(sonDoc.Substring(0, sonDoc.IndexOf("«")), targetCase)
+                    res = DeclensionUtils.GetTextToPadezh(sonDoc.Substring(0, sonDoc.IndexOf("«")), targetCase)
                     res += sonDoc.Substring(sonDoc.IndexOf("«"))
                 End If
             Else
-                res = StringUtils.GetTextToPadezh(sonDoc, targetCase)
+                res = DeclensionUtils.GetTextToPadezh(sonDoc, targetCase)
             End If
         Else
             res = sonDoc
@@ -1527,9 +1527,9 @@ Partial Public Class PacketRequestForm
             ' CBool is true for any non-zero value of this property.
             Dim hasGenderGeneric As Boolean = CBool(morphValue.РодЧисло)
             If flagFIO Then
-                result = MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(deptorName, Padezh.Родительный, hasGenderGeneric)
+                result = MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(deptorName, Padezh.Genitive, hasGenderGeneric)
             Else
-                result = StringUtils.GetTextToPadezh(deptorName, Padezh.Родительный)
+                result = DeclensionUtils.GetTextToPadezh(deptorName, Padezh.Genitive)
             End If
         Else
             ' Text the analyser cannot handle is returned unchanged.

@@ -107,7 +107,7 @@ Public Class PrepareBridge
                 If (String.IsNullOrEmpty(debtorInfo.Title)) Then
                     debtorInfo.TitleRodPadezh = String.Empty
                 Else
-                    debtorInfo.TitleRodPadezh = GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(debtorFio, OBVEVO.Domain.Declension.Padezh.Rodit)
+                    debtorInfo.TitleRodPadezh = GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(debtorFio, OBVEVO.Domain.Declension.Padezh.Genitive)
                 End If
             Case "РИ"
                 If (String.IsNullOrEmpty(debtorInfo.Title)) Then
@@ -122,8 +122,8 @@ Public Class PrepareBridge
                     debtorInfo.Title = String.Empty
                     debtorInfo.TitleRodPadezh = String.Empty
                 Else
-                    debtorInfo.Title = StringUtils.GetTextToPadezh(assport.name, OBVEVO.Domain.Declension.Padezh.Rodit)
-                    debtorInfo.TitleRodPadezh = StringUtils.GetTextToPadezh(assport.name, OBVEVO.Domain.Declension.Padezh.Rodit)
+                    debtorInfo.Title = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(assport.name, OBVEVO.Domain.Declension.Padezh.Genitive)
+                    debtorInfo.TitleRodPadezh = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(assport.name, OBVEVO.Domain.Declension.Padezh.Genitive)
 
                 End If
         End Select
@@ -274,9 +274,9 @@ Public Class PrepareBridge
         If (Not assport.IsshortsroNull) Then
             ' shortsro is read through the untyped DataRow indexer. When it is null, the SRO name
             ' is built from memberof instead.
-            sro.Title = StringUtils.GetTextToPadezh(DirectCast(assport, System.Data.DataRow)("shortsro").ToString(), OBVEVO.Domain.Declension.Padezh.Rodit)
+            sro.Title = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DirectCast(assport, System.Data.DataRow)("shortsro").ToString(), OBVEVO.Domain.Declension.Padezh.Genitive)
         Else
-            sro.Title = BO.ManagerBO.GetSroNameToPadezh(DirectCast(assport, System.Data.DataRow)("memberof").ToString(), OBVEVO.Domain.Declension.Padezh.Rodit)
+            sro.Title = BO.ManagerBO.GetSroNameToPadezh(DirectCast(assport, System.Data.DataRow)("memberof").ToString(), OBVEVO.Domain.Declension.Padezh.Genitive)
         End If
         If (Not assport.Issro_innNull) Then
             sro.Inn = assport.sro_inn
@@ -386,7 +386,7 @@ Public Class PrepareBridge
         Dim cd As ContactDS.ContactRow = BO.ContactBO.GetById(assport.contact_id, Nothing, Nothing).Contact(0)
         If (Not cd.IslastnameNull) Then
             courtInfo.Title = cd.lastname
-            courtInfo.TitleRodPadezh = StringUtils.GetTextToPadezh(cd.lastname, OBVEVO.Domain.Declension.Padezh.Rodit)
+            courtInfo.TitleRodPadezh = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(cd.lastname, OBVEVO.Domain.Declension.Padezh.Genitive)
         Else
             courtInfo.Title = String.Empty
             courtInfo.TitleRodPadezh = String.Empty

@@ -140,9 +140,9 @@ Public Class ProcedureDocumentBuilder
         End If
         Dim contactname As String = prosecution.ControlPersons(0).Contact.FullName 'ФИО КДЛ
         Dim controlprs As GARTARO.Subsidiary.Data.ControlPerson = prosecution.ControlPersons(0) 'Все контрольные лица
-        Dim contactname_rp As String = StringUtils.GetTextToPadezh(contactname, Padezh.Родительный) 'ФИО КДЛ в Родительном падеже
-        Dim contactname_vp As String = StringUtils.GetTextToPadezh(contactname, Padezh.Винительный) 'ФИО КДЛ в Винительном падеже(кого?)
-        Dim contactname_tp As String = StringUtils.GetTextToPadezh(contactname, Padezh.Творительный) 'ФИО КДЛ в Творительном падеже(кем?)
+        Dim contactname_rp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Padezh.Genitive) 'ФИО КДЛ в Родительном падеже
+        Dim contactname_vp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Padezh.Accusative) 'ФИО КДЛ в Винительном падеже(кого?)
+        Dim contactname_tp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Padezh.Ablative) 'ФИО КДЛ в Творительном падеже(кем?)
 
         content.Append("<contactname_rp>").Append(contactname_rp).AppendLine("</contactname_rp>") 'ФИО КДЛ в Родительном падеже
         content.Append("<contactname_vp>").Append(contactname_vp).AppendLine("</contactname_vp>") 'ФИО КДЛ в Винительном падеже

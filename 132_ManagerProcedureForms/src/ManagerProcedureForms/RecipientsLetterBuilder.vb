@@ -310,7 +310,7 @@ Namespace ManagerProcedureForms
             Dim result As String
             Dim simpleName As String = StringUtils.FullName(_debtorRow.first_name, _debtorRow.middle_name, _debtorRow.last_name)
             If asDeclension Then
-                result = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(DebtorDeclension.GetNameDeclension(_debtorRow), Padezh.Imeni)
+                result = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(DebtorDeclension.GetNameDeclension(_debtorRow), Padezh.Nominative)
             Else
                 result = simpleName
             End If

@@ -115,7 +115,7 @@ Public Class RequestPackageGenerator
                 If obj IsNot Nothing Then
                     ' IIf evaluates both branches, so both declension calls always run and only
                     ' the chosen result is kept.
-                    _spouseFio = IIf(obj.ЯвляетсяФИО, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(options.SpouseFIO, Padezh.VinPad, obj.РодЧисло), StringUtils.GetTextToPadezh(options.SpouseFIO, Padezh.VinPad))
+                    _spouseFio = IIf(obj.ЯвляетсяФИО, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(options.SpouseFIO, Padezh.Accusative, obj.РодЧисло), DeclensionUtils.GetTextToPadezh(options.SpouseFIO, Padezh.Accusative))
                 End If
                 ' This builds the surname plus initials, so "Surname Name Patronymic" gives
                 ' "Surname_NP". Double spaces produce empty parts, which the whitespace checks
@@ -197,7 +197,7 @@ Public Class RequestPackageGenerator
 
             Dim obj As Slepov.Russian.Morpher.IСклоняемое = New Slepov.Russian.Morpher.Склонятель().Проанализировать(options.SpouseFIO)
             If obj IsNot Nothing Then
-                _spouseFio = IIf(obj.ЯвляетсяФИО, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(options.SpouseFIO, Padezh.VinPad, obj.РодЧисло), StringUtils.GetTextToPadezh(options.SpouseFIO, Padezh.VinPad))
+                _spouseFio = IIf(obj.ЯвляетсяФИО, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(options.SpouseFIO, Padezh.Accusative, obj.РодЧисло), DeclensionUtils.GetTextToPadezh(options.SpouseFIO, Padezh.Accusative))
             End If
             Dim splitFio() As String = _spouseFio.Split(" ")
             If splitFio.Length > 0 Then fileSuffix.AppendFormat("{0}_", splitFio(0))

@@ -53,21 +53,21 @@ Public Class SpouseFormatter
         ' The third argument is the negation of GetGenderByMiddleName, so gender comes from the
         ' middle name alone. Every declension call in this class uses the same expression, so
         ' change them together.
-        Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Родительный, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
+        Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Genitive, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
     End Function
 
     ''' <summary>
     ''' Full name in the instrumental case (Творительный).
     ''' </summary>
     Public Shared Function GetFullNameCaseTwo(spouse As OBVEVO.Domain.DebtorFamily.Spouse.Spouse) As String
-        Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Творительный, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
+        Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Ablative, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
     End Function
 
     ''' <summary>
     ''' Full name in the dative case (Дательный).
     ''' </summary>
     Public Shared Function GetFullNameCaseThree(spouse As OBVEVO.Domain.DebtorFamily.Spouse.Spouse) As String
-        Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Дательный, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
+        Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Dative, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
     End Function
 
     ''' <summary>
@@ -100,7 +100,7 @@ Public Class SpouseFormatter
     ''' they are. For example "Иванову П.С.". With no first name it gives "Иванову С.".
     ''' </summary>
     Public Shared Function FormatSurnameWithInitials(spouse As OBVEVO.Domain.DebtorFamily.Spouse.Spouse) As String
-        Dim lastName As String = ExclusionWordsName.GetLastNameToPadezh(spouse.LastName, Padezh.Дательный, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
+        Dim lastName As String = ExclusionWordsName.GetLastNameToPadezh(spouse.LastName, Padezh.Dative, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
 
         ' IsNullOrWhiteSpace guards Substring(0, 1) on the trimmed value. A whitespace-only name
         ' would otherwise throw.

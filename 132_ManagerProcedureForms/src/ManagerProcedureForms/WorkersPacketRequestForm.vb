@@ -559,7 +559,7 @@ Partial Public Class WorkersPacketRequestForm
                                 If nameTo.StartsWith("ИП ") OrElse nameTo.StartsWith("ООО ") OrElse nameTo.StartsWith("ПАО ") Then
                                     isFIO = False
                                 End If
-                                envD.ToName = If(isFIO, GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(nameTo, Padezh.Dative, hasGenitive), StringUtils.GetTextToPadezh(nameTo, Padezh.Dative))
+                                envD.ToName = If(isFIO, GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(nameTo, Padezh.Dative, hasGenitive), GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(nameTo, Padezh.Dative))
                             End If
                         End If
                     Else
@@ -790,7 +790,7 @@ Partial Public Class WorkersPacketRequestForm
                             .FirstName = worker.firstname,
                             .MiddleName = worker.middlename,
                             .Position = worker.position,
-                            .PositionGenetive = StringUtils.GetTextToPadezh(worker.position, Padezh.Genitive),
+                            .PositionGenetive = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(worker.position, Padezh.Genitive),
                             .FullNameGenetive = GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(sbFullFio.ToString, Padezh.Genitive, Not worker.sex),
                             .FullNameDative = GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(sbFullFio.ToString, Padezh.Dative, Not worker.sex),
                             .Address = address

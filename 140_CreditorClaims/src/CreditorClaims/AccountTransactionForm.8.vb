@@ -278,7 +278,7 @@ Partial Public Class AccountTransactionForm
                 msg &= ", изменили кредитора " + curClaim._name + " на " + creditor
             End If
         End If
-        eventText &= "Требование " + StringUtils.CreditorQueueName2(curClaim._queue, curClaim._part, False, Declension.Padezh.Roditelny)
+        eventText &= "Требование " + StringUtils.CreditorQueueName2(curClaim._queue, curClaim._part, False, OBVEVO.Domain.Declension.Padezh.Genitive)
 
         Dim logsCntrl = New LogsController
         logsCntrl.AddLogsToRow(curClaim, eventText, msg, WorkspaceState.CurrentUser.Id, _manProcId, True, False)

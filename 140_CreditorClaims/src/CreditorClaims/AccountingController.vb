@@ -1074,7 +1074,7 @@ Public Class AccountingController
         Dim Simple_Dc As String
         Dim rowType As Type = accDatadeleted.GetType
         If rowType Is GetType(CreditorRegistryDS.CreditorClaimRow) Then
-            Simple_Bp += "требования " + StringUtils.CreditorQueueName2(CType(accDatadeleted("_queue"), Byte), CType(accDatadeleted("_part"), Byte), False, OBVEVO.Domain.Declension.Padezh.Roditelny)
+            Simple_Bp += "требования " + StringUtils.CreditorQueueName2(CType(accDatadeleted("_queue"), Byte), CType(accDatadeleted("_part"), Byte), False, OBVEVO.Domain.Declension.Padezh.Genitive)
             If Not accDatadeleted.IsNull("claim_date") Then
                 Simple_Dc = String.Format("Требование кредитора {0}, дата возникновения: {1}, размер: {2}", accDatadeleted("_name"), accDatadeleted("claim_date").ToShortDateString, accDatadeleted("claim_sum"))
             Else

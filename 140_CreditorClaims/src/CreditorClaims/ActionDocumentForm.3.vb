@@ -106,7 +106,7 @@ Partial Public Class ActionDocumentForm
                         ' "rpname" plus the suffix also holds "name" plus the suffix and would
                         ' otherwise get the undeclined name.
                         If dataName.IndexOf("rpname" & creditorSuffix) > -1 Then
-                            row(5) = StringUtils.GetTextToPadezh(printMemberInfo.FullName, Padezh.Родительный)
+                            row(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(printMemberInfo.FullName, Padezh.Genitive)
                         ElseIf dataName.IndexOf("name" & creditorSuffix) > -1 Then
                             row(5) = printMemberInfo.FullName
                         ElseIf dataName.IndexOf("address" & creditorSuffix) > -1 Then
@@ -223,13 +223,13 @@ Partial Public Class ActionDocumentForm
                                 ' addressed to its head, with the organisation name in the
                                 ' genitive.
                                 If contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
-                                    row(5) = StringUtils.GetTextToPadezh(sName, Padezh.Дательный)
+                                    row(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(sName, Padezh.Dative)
                                 Else
-                                    row(5) = "Руководителю " & StringUtils.GetTextToPadezh(sName, Padezh.Родительный)
+                                    row(5) = "Руководителю " & GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(sName, Padezh.Genitive)
                                 End If
                             ElseIf dataName.IndexOf("rpname" & creditorSuffix) > -1 Then
                                 sName = ContactBO.GetFullName(contact)
-                                row(5) = StringUtils.GetTextToPadezh(sName, Padezh.Родительный)
+                                row(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(sName, Padezh.Genitive)
                             ElseIf dataName.IndexOf("name" & creditorSuffix) > -1 Then
                                 If contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
                                     sName = ContactBO.GetFullName(contact)
@@ -403,13 +403,13 @@ Partial Public Class ActionDocumentForm
                                 End If
 
                                 If dataName.IndexOf("name_tv_p" & debtorSuffix) > -1 Then
-                                    row(5) = CStr(IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(debitorName, Padezh.Творительный, isFemaleFNO), StringUtils.GetTextToPadezh(debitorName, Padezh.Творительный)))
+                                    row(5) = CStr(IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(debitorName, Padezh.Ablative, isFemaleFNO), GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(debitorName, Padezh.Ablative)))
                                 ElseIf dataName.IndexOf("name_r_p" & debtorSuffix) > -1 Then
-                                    row(5) = CStr(IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(debitorName, Padezh.Родительный, isFemaleFNO), StringUtils.GetTextToPadezh(debitorName, Padezh.Родительный)))
+                                    row(5) = CStr(IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(debitorName, Padezh.Genitive, isFemaleFNO), GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(debitorName, Padezh.Genitive)))
                                 ElseIf dataName.IndexOf("name_dat_p" & debtorSuffix) > -1 Then
-                                    row(5) = CStr(IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(debitorName, Padezh.Дательный, isFemaleFNO), StringUtils.GetTextToPadezh(debitorName, Padezh.Дательный)))
+                                    row(5) = CStr(IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(debitorName, Padezh.Dative, isFemaleFNO), GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(debitorName, Padezh.Dative)))
                                 ElseIf dataName.IndexOf("name_v_p" & debtorSuffix) > -1 Then
-                                    row(5) = CStr(IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(debitorName, Padezh.Предложный, isFemaleFNO), StringUtils.GetTextToPadezh(debitorName, Padezh.Предложный)))
+                                    row(5) = CStr(IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(debitorName, Padezh.PrepositionalNoPreposition, isFemaleFNO), GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(debitorName, Padezh.PrepositionalNoPreposition)))
                                 Else
                                     row(5) = debitorName
                                 End If
@@ -447,11 +447,11 @@ Partial Public Class ActionDocumentForm
                             If Not dr.Isdebt_document_reasonNull() Then
                                 row(5) = dr.debt_document_reason
                                 If dataName.IndexOf("document_reason_r_p" & debtorSuffix) > -1 Then
-                                    row(5) = StringUtils.GetTextToPadezh(dr.debt_document_reason, Padezh.Родительный)
+                                    row(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dr.debt_document_reason, Padezh.Genitive)
                                 ElseIf dataName.IndexOf("document_reason_dat_p" & debtorSuffix) > -1 Then
-                                    row(5) = StringUtils.GetTextToPadezh(dr.debt_document_reason, Padezh.Дательный)
+                                    row(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dr.debt_document_reason, Padezh.Dative)
                                 ElseIf dataName.IndexOf("document_reason_tv_p" & debtorSuffix) > -1 Then
-                                    row(5) = StringUtils.GetTextToPadezh(dr.debt_document_reason, Padezh.Творительный)
+                                    row(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(dr.debt_document_reason, Padezh.Ablative)
                                 End If
                             End If
                         ElseIf dataName.IndexOf("number_reason" & debtorSuffix) > -1 Then
@@ -523,11 +523,11 @@ Partial Public Class ActionDocumentForm
                                 End If
                                 If dataName.IndexOf("collection_case_court_tvor" & debtorSuffix) > -1 Then
                                     If Not court.CourtTitle.Equals(String.Empty) Then
-                                        row(5) = StringUtils.GetTextToPadezh(court.CourtTitle, Padezh.Творительный)
+                                        row(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(court.CourtTitle, Padezh.Ablative)
                                     End If
                                 ElseIf dataName.IndexOf("collection_case_court_rod" & debtorSuffix) > -1 Then
                                     If Not court.CourtTitle.Equals(String.Empty) Then
-                                        row(5) = StringUtils.GetTextToPadezh(court.CourtTitle, Padezh.Родительный)
+                                        row(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(court.CourtTitle, Padezh.Genitive)
                                     End If
                                 End If
                             End If
@@ -562,11 +562,11 @@ Partial Public Class ActionDocumentForm
 
                                     If isRod Then
                                         If Not String.IsNullOrEmpty(exDoc.NameOfTheBailiff) Then
-                                            row(5) = ExclusionWordsName.GetFIOToPadezh(exDoc.NameOfTheBailiff, Padezh.Родительный, isFemaleFNO)
+                                            row(5) = ExclusionWordsName.GetFIOToPadezh(exDoc.NameOfTheBailiff, Padezh.Genitive, isFemaleFNO)
                                         End If
                                     ElseIf isDat Then
                                         If Not String.IsNullOrEmpty(exDoc.NameOfTheBailiff) Then
-                                            row(5) = ExclusionWordsName.GetFIOToPadezh(exDoc.NameOfTheBailiff, Padezh.Дательный, isFemaleFNO)
+                                            row(5) = ExclusionWordsName.GetFIOToPadezh(exDoc.NameOfTheBailiff, Padezh.Dative, isFemaleFNO)
                                         End If
                                     End If
                                 End If
@@ -880,11 +880,11 @@ Partial Public Class ActionDocumentForm
 
                                     ' Only names recognised as personal names are declined.
                                     ' Organisation names appear unchanged in all three cases.
-                                    creditorName = IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Творительный, isFemaleFNO), deal.Контрагент.Наименование)
+                                    creditorName = IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Ablative, isFemaleFNO), deal.Контрагент.Наименование)
                                     nsb.AppendFormat("<name_tp>" & creditorName & "</name_tp>\r\n")
-                                    creditorName = IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Родительный, isFemaleFNO), deal.Контрагент.Наименование)
+                                    creditorName = IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Genitive, isFemaleFNO), deal.Контрагент.Наименование)
                                     nsb.AppendFormat("<name_rp>" & creditorName & "</name_rp>\r\n")
-                                    creditorName = IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Дательный, isFemaleFNO), deal.Контрагент.Наименование)
+                                    creditorName = IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Dative, isFemaleFNO), deal.Контрагент.Наименование)
                                     nsb.AppendFormat("<name_dp>" & creditorName & "</name_dp>\r\n")
 
                                     If (Not String.IsNullOrEmpty(deal.Договор.Название)) Then

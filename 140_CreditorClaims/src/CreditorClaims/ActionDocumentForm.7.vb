@@ -376,7 +376,7 @@ Namespace CreditorClaims
                             ' Only name_tv_p keys pass the name through GetTextToPadezh; other
                             ' keys keep DebitorName as stored.
                             If CStr(row(2)).ToLower.IndexOf("name_tv_p" + suffix) > -1 Then
-                                debtorName = OBVEVO.Common.StringUtils.GetTextToPadezh(debtorName, OBVEVO.Domain.Declension.Padezh.ТВИ_О)
+                                debtorName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(debtorName, OBVEVO.Domain.Declension.Padezh.Ablative)
                             End If
                             address = debtData.DeptorsDebt(0).DebitorAddress
                         End If

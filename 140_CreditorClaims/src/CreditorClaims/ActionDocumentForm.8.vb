@@ -68,8 +68,8 @@ Partial Public Class ActionDocumentForm
       End If
       ' IIf evaluates both arguments, so GetFIOToPadezh runs even when the name is not recognised
       ' as a full name. In that case its result is discarded and the name is used as is.
-      Dim contragentTo_ As String = CStr(IIf(FIO, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Datelnyj, FIOGender), deal.Контрагент.Наименование))
-      Dim contragentOt_ As String = CStr(IIf(FIO, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Imenitelnyj, FIOGender), deal.Контрагент.Наименование))
+      Dim contragentTo_ As String = CStr(IIf(FIO, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Dative, FIOGender), deal.Контрагент.Наименование))
+      Dim contragentOt_ As String = CStr(IIf(FIO, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Nominative, FIOGender), deal.Контрагент.Наименование))
 
       For Each d As Исполнение In deal.Исполнение
          iExec += 1

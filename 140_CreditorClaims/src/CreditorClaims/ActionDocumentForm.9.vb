@@ -69,7 +69,7 @@ Partial Public Class ActionDocumentForm
                         If RequestDescriptionBuilder.AutoInsurersUnionNames.Any(AddressOf MatchesSenderName) Then
                             rowParam1.value = _mailOutRecord.sender
                         Else
-                            rowParam1.value = OBVEVO.Common.StringUtils.GetTextToPadezh(_mailOutRecord.sender, Padezh.Tvoritelnii)
+                            rowParam1.value = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(_mailOutRecord.sender, Padezh.Ablative)
                         End If
                     End If
                     If rowParam1.dataname = "data_from_request.request" Then

@@ -72,14 +72,14 @@ Public Class AmountDistributionForm
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Me.ChangeCombo_DrawMode()
-            Me.Text = Me.Text & " " & OBVEVO.Common.StringUtils.CreditorQueueName2(_creditorType, _debtorType, _accountTakeState, OBVEVO.Domain.Declension.Padezh.Roditelny)
+            Me.Text = Me.Text & " " & OBVEVO.Common.StringUtils.CreditorQueueName2(_creditorType, _debtorType, _accountTakeState, OBVEVO.Domain.Declension.Padezh.Genitive)
             ' With no claims or a zero total, OK is disabled and the date and sum are left
             ' unfilled.
             If _allClaims.Count = 0 Then
-                Info(Me, "Требований по " & OBVEVO.Common.StringUtils.CreditorQueueName(_creditorType, _debtorType, _accountTakeState, OBVEVO.Domain.Declension.Padezh.Roditelny) & " не найдено.")
+                Info(Me, "Требований по " & OBVEVO.Common.StringUtils.CreditorQueueName2(_creditorType, _debtorType, _accountTakeState, OBVEVO.Domain.Declension.Padezh.Genitive) & " не найдено.")
                 Me.btnOk.Enabled = False
             ElseIf CDec(_limitClientSum) = 0 Then
-                Info(Me, "Общая сумма требований по " & OBVEVO.Common.StringUtils.CreditorQueueName(_creditorType, _debtorType, _accountTakeState, OBVEVO.Domain.Declension.Padezh.Roditelny) & " равна нулю.")
+                Info(Me, "Общая сумма требований по " & OBVEVO.Common.StringUtils.CreditorQueueName2(_creditorType, _debtorType, _accountTakeState, OBVEVO.Domain.Declension.Padezh.Genitive) & " равна нулю.")
                 Me.btnOk.Enabled = False
             Else
                 ' Setting the date fires mtbDatePaid_TextChanged first. The sum is set afterwards,

@@ -190,7 +190,7 @@ Public Class BuildingClipboardImporter
         Dim defPerm = ContactBO.GetById(mpDs.ManagerProcedure(0).contact_id, Nothing)
         Dim mpRow = mpDs.ManagerProcedure(0)
         Dim person = defPerm.Contact(0)
-        Dim p As String = StringUtils.GetTextToPadezh(person.lastname, Declension.Padezh.Родительный)
+        Dim p As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(person.lastname, OBVEVO.Domain.Declension.Padezh.Genitive)
         If p = String.Empty Then p = person.ContactFullName
         Dim last_name As String = p
         Dim court As String = String.Empty

@@ -258,7 +258,7 @@ Partial Public Class ClaimEditForm
         ' lists differ.
         _initialSelection = _selectionList.ToList
 
-        Me.Text = "Требование " & StringUtils.CreditorQueueName2(_queue, 0, False, Padezh.Roditelny)
+        Me.Text = "Требование " & StringUtils.CreditorQueueName2(_queue, 0, False, Padezh.Genitive)
         If Settings.Instance.ASaveLog Then
             ' Must follow the title assignment, because the title becomes part of the log prefix.
             _logPrefix &= Me.Text
@@ -537,7 +537,7 @@ Partial Public Class ClaimEditForm
             End If
             ' A claim dated before the start gets the past procedure name; on or after the start,
             ' the current one. Both are in the genitive case.
-            lblClaimProcedure.Text = "Обязательство возникло в ходе " & If(CDate(mtbClaimDate.Text) < procedureStart, StringUtils.GetTextToPadezh(DBCommon.GetPastProcedureName(ManProcRow.procedure_id), Padezh.Roditelny), StringUtils.GetTextToPadezh(DBCommon.GetCurrentProcedureName(ManProcRow.procedure_id), Padezh.Roditelny))
+            lblClaimProcedure.Text = "Обязательство возникло в ходе " & If(CDate(mtbClaimDate.Text) < procedureStart, GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DBCommon.GetPastProcedureName(ManProcRow.procedure_id), Padezh.Genitive), GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DBCommon.GetCurrentProcedureName(ManProcRow.procedure_id), Padezh.Genitive))
         Else
             lblClaimProcedure.Text = String.Empty
         End If

@@ -144,7 +144,7 @@ Public Class ContactGrid
             ' Assigning fulladdress raises RowChanged again for the same row; this flag stops that
             ' nested call from recomputing and recursing.
             m_disableFullAddressCalc = True
-            row.fulladdress = StringUtils.Address("", row.region1, row.city, row.a_address, StringUtils.AddressForm.WithoutIndex)
+            row.fulladdress = OBVEVO.Common.StringUtils.Address("", row.region1, row.city, row.a_address, OBVEVO.Common.StringUtils.AddressForm.WithoutIndex)
             ' An empty address stays empty rather than becoming just the postal code.
             If Not (row.fulladdress = String.Empty) Then
                 ' The setting puts the postal code either last ("City, Street, Index") or first

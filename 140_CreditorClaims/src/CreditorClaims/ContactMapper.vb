@@ -224,13 +224,13 @@ Namespace CreditorClaims
                                                организация.region1,
                                                организация.city,
                                                организация.a_address,
-                                               AddressForm.Legacy)
+                                               AddressForm.Full)
 
             Dim СorrespondenceAddress = StringUtils.Address(организация.post_index2,
                                                             организация.region2,
                                                             организация.city2,
                                                             организация.a_address2,
-                                                            AddressForm.Legacy)
+                                                            AddressForm.Full)
 
             ' A structured bank uses the separate bank columns, and an unstructured one keeps only
             ' the free-text requisites.
@@ -319,7 +319,7 @@ Namespace CreditorClaims
                                                                                    организация.region1,
                                                                                    организация.city,
                                                                                    организация.a_address,
-                                                                                   AddressForm.Legacy),
+                                                                                   AddressForm.Full),
                                                     .IsStructured = True,
                                                     .BIK = организация.firstname,
                                                     .CorrespondentAccount = организация.middlename

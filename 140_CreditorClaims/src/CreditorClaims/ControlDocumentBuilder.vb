@@ -135,9 +135,9 @@ Public Class ControlDocumentBuilder
 
 
         ' Declined once and reused in the header and in every item.
-        Dim contactName_Rp As String = StringUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Rodilniy)
-        Dim contactName_Vp As String = StringUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Vinitelniy)
-        Dim contactName_Tp As String = StringUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Tvoritelniy)
+        Dim contactName_Rp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Genitive)
+        Dim contactName_Vp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Accusative)
+        Dim contactName_Tp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Ablative)
 
 
         sb.Append("<contactname_rp>").Append(contactName_Rp).AppendLine("</contactname_rp>")

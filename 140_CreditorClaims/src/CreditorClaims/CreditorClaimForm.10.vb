@@ -255,7 +255,7 @@ Partial Public Class CreditorClaimForm
 
         ' Genitive form of lastname. If that comes back empty, the contact's full name is used in
         ' the reason texts.
-        Dim creditorRodPadeg = StringUtils.GetTextToPadezh(rowCreditor.lastname, Declension.Padezh.Roditelniy)
+        Dim creditorRodPadeg = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(rowCreditor.lastname, OBVEVO.Domain.Declension.Padezh.Genitive)
         If creditorRodPadeg = String.Empty Then
             creditorRodPadeg = rowCreditor.ContactFullName
         End If

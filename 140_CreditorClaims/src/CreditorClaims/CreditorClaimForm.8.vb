@@ -124,7 +124,7 @@ Namespace CreditorClaims
             _commitmentEnabled = isFirstQueueProcedureControlStaff3_1or3_2_1 AndAlso Part = 1
             _commitmentLocked = FormMode >= 41 AndAlso FormMode <= 44
 
-            Dim nameInRod As String = StringUtils.CreditorQueueName2(FormMode, Part, IsFourthPriority, Padezh.Roditelny)
+            Dim nameInRod As String = StringUtils.CreditorQueueName2(FormMode, Part, IsFourthPriority, Padezh.Genitive)
             If FormMode = 50 Then nameInRod = nameInRod.ToLower
             Text = String.Format("Требование {0}", nameInRod)
             If Settings.Instance.ASaveLog Then

@@ -121,7 +121,7 @@ Partial Public Class CreditorClaimForm2 : Inherits System.Windows.Forms.Form
 
         ' The declined last name of the procedure's contact is used. When that is empty, the full
         ' contact name is used instead.
-        Dim crName As String = OBVEVO.Common.StringUtils.GetTextToPadezh(cont.Contact(0).lastname, OBVEVO.Domain.Declension.Padezh.R)
+        Dim crName As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(cont.Contact(0).lastname, OBVEVO.Domain.Declension.Padezh.Genitive)
         If crName = String.Empty Then crName = cont.Contact(0).ContactFullName
 
         ' Saved so that choosing a court-based reason can re-run NormalizeCourtName on the same

@@ -114,7 +114,7 @@ Public Class CreditorClaimService2
         If pCredReg.CreditorClaim.Count > 0 Then
             Dim isbuildertype As Boolean = DeptorBO.IsBuilder(ManagerProcedureBO.GetByManProcId(ManProcId).ManagerProcedure(0).deptor_id, Nothing)
             For Each row As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow In pCredReg.CreditorClaim
-                row._queueString = OBVEVO.Common.StringUtils.CreditorQueueName2(row._queue, row._part, isbuildertype, OBVEVO.Domain.Declension.Padezh.Imenitelny)
+                row._queueString = OBVEVO.Common.StringUtils.CreditorQueueName2(row._queue, row._part, isbuildertype, OBVEVO.Domain.Declension.Padezh.Nominative)
             Next
         End If
     End Sub

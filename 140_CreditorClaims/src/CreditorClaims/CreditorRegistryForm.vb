@@ -384,7 +384,7 @@ Public Class CreditorRegistryForm
 
         txtProcedure.Text = ManagerProcedure.p_name
         txtDeptor.Text = ManagerProcedure.d_name
-        txtQueue.Text = OBVEVO.Common.StringUtils.CreditorQueueName(table(0).queue, table(0).part, OBVEVO.Data.BO.DeptorBO.IsBuilder(ManagerProcedure.deptor_id, Nothing), OBVEVO.Domain.Declension.Padezh.Imenitelny)
+        txtQueue.Text = OBVEVO.Common.StringUtils.CreditorQueueName2(table(0).queue, table(0).part, OBVEVO.Data.BO.DeptorBO.IsBuilder(ManagerProcedure.deptor_id, Nothing), OBVEVO.Domain.Declension.Padezh.Nominative)
         txtCreditor.Text = OBVEVO.Data.DBCommon.StringDBValue(row, "_name", OBVEVO.Data.DBCommon.DBTypeEnum.String)
         ' The entry number is shown from the caller's group title, not from the row.
         txtNumberLine.Text = _cal_group_title.ToString()

@@ -272,7 +272,7 @@ Public Class CreditorRegistryForm2
 
             ' Очередь
 
-            Me.txtQueue.Text = StringUtils.CreditorQueueName(.Item(0).queue, .Item(0).part, DeptorBO.IsBuilder(set_data_ds.ManagerProcedure(0).deptor_id, Nothing), Padezh.Imenitelny)
+            Me.txtQueue.Text = StringUtils.CreditorQueueName2(.Item(0).queue, .Item(0).part, DeptorBO.IsBuilder(set_data_ds.ManagerProcedure(0).deptor_id, Nothing), Padezh.Nominative)
 
             ' Кредитор
             Me.txtCreditor.Text = DBCommon.StringDBValue(get_creditor_registry_get_row, "_name", DBTypeEnum.String)

@@ -109,7 +109,7 @@ Namespace CreditorClaims
                 ' description text.
                 Dim deb = DebtorDeclension.GetNameDeclension(debtor)
                 contactRow.description =
-                    $"Контрагент создан при добавлении супруга должника {DeclensionUtils.GetFullName(deb, Padezh.Id)}"
+                    $"Контрагент создан при добавлении супруга должника {DeclensionUtils.GetFullName(deb, Padezh.Genitive)}"
                 contacts.Contact.AddContactRow(contactRow)
             Next
 

@@ -94,13 +94,13 @@ Public Class DistributionForm
     ''' <remarks></remarks>
     Private Sub FormCreditorAssign_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            Me.Text = Me.Text & " " & StringUtils.CreditorQueueName2(Me.queried, Me.EFRSBtype, Me.reestrClass, OBVEVO.Domain.Declension.Padezh.R) '"первой очереди"
+            Me.Text = Me.Text & " " & StringUtils.CreditorQueueName2(Me.queried, Me.EFRSBtype, Me.reestrClass, OBVEVO.Domain.Declension.Padezh.Genitive) '"первой очереди"
             'Предопределенные условия
             If Me.allowedClaims.Count = 0 Then
-                Alert.Info(Me, "Требований включенных в реестр по " & StringUtils.CreditorQueueName(Me.queried, Me.EFRSBtype, Me.reestrClass, OBVEVO.Domain.Declension.Padezh.R) & " не найдено. В распределении участвуют только ""Включенные в реестр"" требования.")
+                Alert.Info(Me, "Требований включенных в реестр по " & StringUtils.CreditorQueueName2(Me.queried, Me.EFRSBtype, Me.reestrClass, OBVEVO.Domain.Declension.Padezh.Genitive) & " не найдено. В распределении участвуют только ""Включенные в реестр"" требования.")
                 btnOk.Enabled = False
             ElseIf CDec(Me._sum) = 0 Then
-                Alert.Info(Me, "Общая сумма требований по " & StringUtils.CreditorQueueName(Me.queried, Me.EFRSBtype, Me.reestrClass, OBVEVO.Domain.Declension.Padezh.R) & " равна нулю.")
+                Alert.Info(Me, "Общая сумма требований по " & StringUtils.CreditorQueueName2(Me.queried, Me.EFRSBtype, Me.reestrClass, OBVEVO.Domain.Declension.Padezh.Genitive) & " равна нулю.")
                 btnOk.Enabled = False
             Else
                 ' The dates are prefilled only when there are claims and a non-zero total.

@@ -52,7 +52,7 @@ Module EnvelopeBuilder
                 ' The debtor is declined (as a full personal name if physical, otherwise as text).
                 ' The manager's last, first and middle names follow undeclined in parentheses.
                 FromName = String.Format("{0} ({1} {2} {3})",
-                         If(isPhysical, GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(deptorNameDeclension, padezh), OBVEVO.Common.StringUtils.GetTextToPadezh(deptorName, padezh)).ToString(),
+                         If(isPhysical, GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(deptorNameDeclension, padezh), GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(deptorName, padezh)).ToString(),
                          messager.lastname, messager.firstname, messager.middlename)
             Case 4
                 ' Mode 4 uses the full title, declined into padezh. Mode 5 below uses the
@@ -62,7 +62,7 @@ Module EnvelopeBuilder
                     FromName = deptorName & " " & OBVEVO.Data.BO.ManagerBO.GetManagerName(operatorID, False)
                 Else
                     FromName = String.Format("{0} {1} {2}",
-                        OBVEVO.Common.StringUtils.GetTextToPadezh(ap, padezh),
+                        GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(ap, padezh),
                         IIf(isPhysical, GARTARO.NameDeclension.Core.DeclensionUtils.GetShortName(deptorNameDeclension, padezh), deptorName).ToString(),
                         OBVEVO.Data.BO.ManagerBO.GetManagerName(operatorID, True, , True)
                     )
@@ -135,14 +135,14 @@ Module EnvelopeBuilder
             data.FromNameGenitive = data.FromName
 
             data.FromNameDative = BuildFromName(operatorID, managerProcedureType, DeptorInfo,
-                OBVEVO.Domain.Declension.Padezh.ДательныйПадеж)
+                OBVEVO.Domain.Declension.Padezh.Dative)
         Else
             data.FromName = BuildFromName(operatorID, managerProcedureType, DeptorInfo,
                 OBVEVO.Domain.Declension.Padezh.Nominative)
             data.FromNameGenitive = data.FromName
 
             data.FromNameDative = BuildFromName(operatorID, managerProcedureType, DeptorInfo,
-                OBVEVO.Domain.Declension.Padezh.ДательныйПадеж)
+                OBVEVO.Domain.Declension.Padezh.Dative)
 
         End If
         ' Both stay empty for an AddressKind not handled below.
@@ -545,7 +545,7 @@ Module EnvelopeBuilder
             End If
 
             If Not nameTranform Then
-                result = If(isFio, GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(address, OBVEVO.Domain.Declension.Padezh.ДательныйПадеж, манПол), address)
+                result = If(isFio, GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(address, OBVEVO.Domain.Declension.Padezh.Dative, манПол), address)
             End If
         End If
 

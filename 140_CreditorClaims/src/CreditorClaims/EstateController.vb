@@ -582,7 +582,7 @@ Namespace CreditorClaims
                 deptorName = dsDeptor.name
             End If
             If Global.OBVEVO.Data.BO.DeptorBO.IsPhysical(dsDeptor) Then
-                deptorName = StringUtils.GetTextToPadezh(deptorName, OBVEVO.Domain.Declension.Padezh.Дательный)
+                deptorName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(deptorName, OBVEVO.Domain.Declension.Padezh.Dative)
             End If
 
             Return PathHelper2.ReplaceInvalidFileNameChars(String.Format("Сводный_анализ_дебиторской_задолженности_перед_{0}_от_{1}_{2}", deptorName, Date.Now.ToShortDateString(), Date.Now.Ticks.ToString()).Replace(" "c, "_"c).Replace("__", "_"), "_"c)

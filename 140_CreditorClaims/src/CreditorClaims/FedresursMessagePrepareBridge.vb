@@ -149,7 +149,7 @@ Namespace CreditorClaims
                     If (String.IsNullOrEmpty(debtorModel.Title)) Then
                         debtorModel.TitleRodPadezh = String.Empty
                     Else
-                        debtorModel.TitleRodPadezh = DeclensionUtils.GetFullName(fioDeclension, Padezh.Padezh1)
+                        debtorModel.TitleRodPadezh = DeclensionUtils.GetFullName(fioDeclension, Padezh.Genitive)
                     End If
                 Case "РИ"
                     If (String.IsNullOrEmpty(debtorModel.Title)) Then
@@ -164,8 +164,8 @@ Namespace CreditorClaims
                         debtorModel.Title = String.Empty
                         debtorModel.TitleRodPadezh = String.Empty
                     Else
-                        debtorModel.Title = GetTextToPadezh(ueInfoText.name, Padezh.Padezh1)
-                        debtorModel.TitleRodPadezh = GetTextToPadezh(ueInfoText.name, Padezh.Padezh1)
+                        debtorModel.Title = DeclensionUtils.GetTextToPadezh(ueInfoText.name, Padezh.Genitive)
+                        debtorModel.TitleRodPadezh = DeclensionUtils.GetTextToPadezh(ueInfoText.name, Padezh.Genitive)
                     End If
             End Select
 
@@ -332,9 +332,9 @@ Namespace CreditorClaims
             'cокращенное наименование организации саморегулируемой организации арбитражных управляющих,
             'членом которой является арбитражный управляющий (в именительном падеже).
             If (Not ueInfoText.IsshortsroNull()) Then
-                manSRO.Title = GetTextToPadezh(ueInfoText("shortsro").ToString(), Padezh.Padezh1)
+                manSRO.Title = DeclensionUtils.GetTextToPadezh(ueInfoText("shortsro").ToString(), Padezh.Genitive)
             Else
-                manSRO.Title = ManagerBO.GetSroNameToPadezh(ueInfoText("memberof").ToString(), Padezh.Padezh1)
+                manSRO.Title = ManagerBO.GetSroNameToPadezh(ueInfoText("memberof").ToString(), Padezh.Genitive)
             End If
 
             'ИНН СРО
@@ -442,7 +442,7 @@ Namespace CreditorClaims
 
             If (Not contact.IslastnameNull) Then
                 courtModel.Title = contact.lastname
-                courtModel.TitleRodPadezh = GetTextToPadezh(contact.lastname, Padezh.Padezh1)
+                courtModel.TitleRodPadezh = DeclensionUtils.GetTextToPadezh(contact.lastname, Padezh.Genitive)
             Else
                 courtModel.Title = String.Empty
                 courtModel.TitleRodPadezh = String.Empty

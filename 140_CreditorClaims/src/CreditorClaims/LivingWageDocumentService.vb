@@ -325,7 +325,7 @@ Public Class LivingWageDocumentService
 	End Function
 
 	Private Function GetSroNameDeclension(sroName As String) As Declension(Of String)
-		Return New Declension(Of String) With {.Nominative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Nominative), .Genitive = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Genitive), .Dative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Dative), .Accusative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Accusative), .Ablative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Ablative), .Prepositional = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Prepositional)}
+		Return New Declension(Of String) With {.Nominative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Nominative), .Genitive = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Genitive), .Dative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Dative), .Accusative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Accusative), .Ablative = ManagerBO.GetSroNameToPadezh(sroName, Padezh.Ablative), .Prepositional = ManagerBO.GetSroNameToPadezh(sroName, Padezh.PrepositionalNoPreposition)}
 	End Function
 
 	Private Function FillFullAddress(address As AddressModel) As AddressModel

@@ -363,7 +363,7 @@ Partial Public Class ManagerProcedureForm
         Dim nameManager As String = String.Empty
         ' The last name is put in the genitive case. An empty result falls back to the full
         ' contact name.
-        nameManager = StringUtils.GetTextToPadezh(contactTitle.Contact(0).lastname, Padezh.Родительный)
+        nameManager = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactTitle.Contact(0).lastname, Padezh.Genitive)
         If nameManager = String.Empty Then
             nameManager = contactTitle.Contact(0).ContactFullName
         End If

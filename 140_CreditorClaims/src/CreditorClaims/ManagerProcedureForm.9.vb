@@ -435,14 +435,14 @@ Partial Public Class ManagerProcedureForm
                             ' manager's name when one exists, and otherwise it is the reply
                             ' sender.
                             If Maila.Istype_requestNull Then
-                                isp = OBVEVO.Common.StringUtils.GetTextToPadezh(Fax.sender, OBVEVO.Domain.Declension.Padezh.Именительный)
+                                isp = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(Fax.sender, OBVEVO.Domain.Declension.Padezh.Nominative)
                             ElseIf CInt(Maila.type_request) = 13 Then
                                 Dim DebtorRow As OBVEVO.Data.DeptorDS.DeptorRow = OBVEVO.Data.BO.DeptorBO.GetById(ProcedureRow.deptor_id).Deptor(0)
                                 If OBVEVO.Data.BO.DeptorBO.IsPhysical(DebtorRow) Then
-                                    Dim ПонФИОЗапрос As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(OBVEVO.Data.BO.DebtorDeclension.GetNameDeclension(DebtorRow), OBVEVO.Domain.Declension.Padezh.Именительный)
+                                    Dim ПонФИОЗапрос As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(OBVEVO.Data.BO.DebtorDeclension.GetNameDeclension(DebtorRow), OBVEVO.Domain.Declension.Padezh.Nominative)
                                     isp = ПонФИОЗапрос
                                 Else
-                                    isp = OBVEVO.Common.StringUtils.GetTextToPadezh(DebtorRow.fullname, OBVEVO.Domain.Declension.Padezh.Именительный)
+                                    isp = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DebtorRow.fullname, OBVEVO.Domain.Declension.Padezh.Nominative)
                                 End If
                             ElseIf CInt(Maila.type_request) = 11 Then
                                 Dim DebtorRow As OBVEVO.Data.DeptorDS.DeptorRow = OBVEVO.Data.BO.DeptorBO.GetById(ProcedureRow.deptor_id).Deptor(0)
@@ -453,10 +453,10 @@ Partial Public Class ManagerProcedureForm
                                 ' missing manager leaves the debtor's name alone.
                                 If Not ИмяУправляющего.Equals(String.Empty) Then
                                     'склоняем имя управляющего
-                                    isp = String.Format("{0}, {1}", isp, GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(ИмяУправляющего, OBVEVO.Domain.Declension.Padezh.Именительный, CUInt(New Slepov.Russian.Morpher.Склонятель().Проанализировать(ИмяУправляющего).РодЧисло)))
+                                    isp = String.Format("{0}, {1}", isp, GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(ИмяУправляющего, OBVEVO.Domain.Declension.Padezh.Nominative, CUInt(New Slepov.Russian.Morpher.Склонятель().Проанализировать(ИмяУправляющего).РодЧисло)))
                                 End If
                             Else
-                                isp = OBVEVO.Common.StringUtils.GetTextToPadezh(Fax.sender, OBVEVO.Domain.Declension.Padezh.Именительный)
+                                isp = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(Fax.sender, OBVEVO.Domain.Declension.Padezh.Nominative)
                             End If
                             If Fax.Isreceipt_dateNull Then
                                 If Not Fax.Isreport_stringNull Then

@@ -141,14 +141,14 @@ Namespace CreditorClaims
                     ' A straight double quote is checked first; "«" is used only when there is no
                     ' straight quote.
                     If name.IndexOf(""""c) > -1 Then
-                        сroName = StringUtils.GetTextToPadezh(name.Substring(0, name.IndexOf(""""c)), targetPadezh)
+                        сroName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(name.Substring(0, name.IndexOf(""""c)), targetPadezh)
                         сroName = сroName & name.Substring(name.IndexOf(""""c))
                     ElseIf name.IndexOf("«") > -1 Then
-                        сroName = StringUtils.GetTextToPadezh(name.Substring(0, name.IndexOf("«")), targetPadezh)
+                        сroName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(name.Substring(0, name.IndexOf("«")), targetPadezh)
                         сroName = сroName & name.Substring(name.IndexOf("«"))
                     End If
                 Else
-                    сroName = StringUtils.GetTextToPadezh(name, targetPadezh)
+                    сroName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(name, targetPadezh)
                 End If
             Else
                 сroName = name
@@ -800,9 +800,9 @@ Namespace CreditorClaims
 
             Select Case typeRequest
                 Case 17
-                    reportString = String.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты интеллектуальной деятельности в {0}", StringUtils.GetTextToPadezh(senderName, Padezh.Ablative))
+                    reportString = String.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты интеллектуальной деятельности в {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(senderName, Padezh.Ablative))
                 Case 3
-                    reportString = String.Format("Направлен запрос в {0} о наличии денежных средств на счете", StringUtils.GetTextToPadezh(senderName, Padezh.Ablative))
+                    reportString = String.Format("Направлен запрос в {0} о наличии денежных средств на счете", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(senderName, Padezh.Ablative))
                 Case 11
                     ' For type 11 the wording depends on the procedure type. tpnaBnkt and tpupBnkt
                     ' get fixed texts; any other procedure gets a generic sentence with the sender
@@ -813,7 +813,7 @@ Namespace CreditorClaims
                         reportString = "Направлен запрос руководителю должника с требованием предоставить сведения об имеющемся имуществе должника и обеспечить передачу бухгалтерской и иной документации должника, печатей, штампов, материальных и иных ценностей конкурсному управляющему на основании абз. 2 п. 2 ст. 126 Федерального закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ."
 
                     Else
-                        reportString = String.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", StringUtils.GetTextToPadezh(senderName, Padezh.Genitive))
+                        reportString = String.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(senderName, Padezh.Genitive))
                     End If
                 Case 13
                     If procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
@@ -1396,7 +1396,7 @@ Namespace CreditorClaims
 
 
                                     envelopeData.ToName = IIf(isFio, ExclusionWordsName.GetFIOToPadezh(name, Padezh.Accusative, isMaleGender),
-                                                             StringUtils.GetTextToPadezh(name, Padezh.Accusative))
+                                                             GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(name, Padezh.Accusative))
 
                                 End If
                             End If

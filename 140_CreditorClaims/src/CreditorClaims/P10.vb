@@ -128,7 +128,7 @@ Public Class MoveClaimForm2
         leadLogsCtrl.AddLogsToRow(_CreditorClaimRowBuilding, message, extMessage, WorkspaceState.CurrentSession.Id, _UserId, False, False)
 
         message = "Создана запись Требование "
-        message += StringUtils.CreditorQueueName2(queue.QueueCode, queue.Variant, True, Declension.Padezh.Roditelny)
+        message += StringUtils.CreditorQueueName2(queue.QueueCode, queue.Variant, True, OBVEVO.Domain.Declension.Padezh.Genitive)
         ' The amount is the formatted building_sum shown on the form, not a value read from the
         ' new row.
         extMessage = String.Format("Требование кредитора {0}, дата включения: {1}, размер: {2}", _CreditorClaimRowBuilding._name, _date.ToShortDateString, txtClaimSum.Text)
@@ -151,7 +151,7 @@ Friend NotInheritable Class ClaimQueueItem
     Public Sub New(ByVal code As Byte, ByVal variantValue As Byte, ByVal nameFlag As Boolean)
         Me.QueueCode = code
         Me.Variant = variantValue
-        DisplayName = StringUtils.CreditorQueueName2(code, variantValue, nameFlag, Declension.Padezh.Imenitelny)
+        DisplayName = StringUtils.CreditorQueueName2(code, variantValue, nameFlag, OBVEVO.Domain.Declension.Padezh.Nominative)
     End Sub
 
     ''' <summary>

@@ -1009,7 +1009,7 @@ Partial Public Class PacketRequestForm
                                 If (recipientName.StartsWith("ИП ") OrElse
                                     recipientName.StartsWith("ООО ") OrElse
                                     recipientName.StartsWith("ПАО ")) Then
-                                    lData.ToName = StringUtils.GetTextToPadezh(recipientName, Padezh.Dative)
+                                    lData.ToName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(recipientName, Padezh.Dative)
                                 Else
                                     Dim затрудняюсьНазватьПеременную = BO.DebtorDeclension.GetNameDeclension(deptor)
                                     Dim первыйВниз =
@@ -1030,7 +1030,7 @@ Partial Public Class PacketRequestForm
                                     End If
                                 Next
                                 If (Not isExclude) Then
-                                    lData.ToName = StringUtils.GetTextToPadezh(recipientName, Padezh.Dative)
+                                    lData.ToName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(recipientName, Padezh.Dative)
                                 End If
                             End If
                         End If
@@ -1280,14 +1280,14 @@ Partial Public Class PacketRequestForm
             If textWithPadezhName.IndexOf(""""c) > -1 OrElse textWithPadezhName.IndexOf("«") > -1 OrElse _
                 textWithPadezhName.IndexOf("»") > -1 Then
                 If textWithPadezhName.IndexOf(""""c) > -1 Then
-                    resultText = StringUtils.GetTextToPadezh(textWithPadezhName.Substring(0, textWithPadezhName.IndexOf(""""c)), padezhIdent)
+                    resultText = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(textWithPadezhName.Substring(0, textWithPadezhName.IndexOf(""""c)), padezhIdent)
                     resultText += textWithPadezhName.Substring(textWithPadezhName.IndexOf(""""c))
                 ElseIf textWithPadezhName.IndexOf("«") > -1 Then
-                    resultText = StringUtils.GetTextToPadezh(textWithPadezhName.Substring(0, textWithPadezhName.IndexOf("«")), padezhIdent)
+                    resultText = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(textWithPadezhName.Substring(0, textWithPadezhName.IndexOf("«")), padezhIdent)
                     resultText += textWithPadezhName.Substring(textWithPadezhName.IndexOf("«"))
                 End If
             Else
-                resultText = StringUtils.GetTextToPadezh(textWithPadezhName, padezhIdent)
+                resultText = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(textWithPadezhName, padezhIdent)
             End If
         Else
             resultText = textWithPadezhName
@@ -1581,7 +1581,7 @@ Partial Public Class PacketRequestForm
             Dim isOneGender As Boolean = declinable.РодЧисло <> 0
             result = If(isFIO,
                         ExclusionWordsName.GetFIOToPadezh(spouseName, Padezh.Accusative, isOneGender),
-                        StringUtils.GetTextToPadezh(spouseName, Padezh.Accusative))
+                        GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(spouseName, Padezh.Accusative))
         Else
             result = spouseName
         End If

@@ -303,9 +303,9 @@ Namespace CreditorClaims
                 manProc.AppointFoundationText = "решением"
             ElseIf managerProcedureRow.beginFoundation = 2 AndAlso managerProcedureRow.appointFoundation = -1 Then
 
-                manProc.AppointFoundationText = "постановлением " + StringUtils.GetTextToPadezh(managerProcedureRow.begin_foundation_court, Padezh.Родительный)
+                manProc.AppointFoundationText = "постановлением " + GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(managerProcedureRow.begin_foundation_court, Padezh.Genitive)
             ElseIf managerProcedureRow.appointFoundation = 2 Then
-                manProc.AppointFoundationText = "постановлением " + StringUtils.GetTextToPadezh(managerProcedureRow.appoint_foundation_court, Padezh.Родительный)
+                manProc.AppointFoundationText = "постановлением " + GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(managerProcedureRow.appoint_foundation_court, Padezh.Genitive)
             Else
                 manProc.AppointFoundationText = "определением "
             End If
@@ -385,7 +385,7 @@ Namespace CreditorClaims
                 model.Region1 = If(debtor.Isregion1Null, "", debtor.region1)
                 model.PostIndex = If(debtor.Ispost_indexNull, "", debtor.post_index)
                 model.PreviousFioList = If(debtor.Isprevious_fio_listNull, "", Deptor.PreviousFIOFormulation.GetFormulationEnd(debtor, True))
-                model.PreviousFioListGenitive = If(debtor.Isprevious_fio_listNull, "", Deptor.PreviousFIOFormulation.GetFormulationEndToPadezh(debtor, Padezh.Родительный))
+                model.PreviousFioListGenitive = If(debtor.Isprevious_fio_listNull, "", Deptor.PreviousFIOFormulation.GetFormulationEndToPadezh(debtor, Padezh.Genitive))
                 If (Not debtor.IsjsonNull() AndAlso Not String.IsNullOrEmpty(debtor.json)) Then
                     Dim personData As DebtorPhysicalModel = JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(debtor.json)
 

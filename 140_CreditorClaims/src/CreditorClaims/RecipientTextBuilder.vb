@@ -311,7 +311,7 @@ Public Class RecipientTextBuilder
 
         If genitive Then
             Dim declensions = BO.DebtorDeclension.GetNameDeclension(_debtorRow)
-            result = DeclensionUtils.GetFullName(declensions, Domain.Declension.Padezh.Rod)
+            result = DeclensionUtils.GetFullName(declensions, Domain.Declension.Padezh.Genitive)
         Else
             result = fullName
         End If

@@ -317,7 +317,7 @@ Public Class RegistryClaimCurContentView
             ' All rows share the group's queue string, so the first row's _queue and _part name
             ' the whole group.
             Dim lastRow = rows.First
-            Dim sTitle As String = StringUtils.CreditorQueueName2(lastRow._queue, lastRow._part, False, Padezh.Imenitelny)
+            Dim sTitle As String = StringUtils.CreditorQueueName2(lastRow._queue, lastRow._part, False, Padezh.Nominative)
 
             Dim currentDate = Date.Today
             Dim confirmed_sum_rest_new As Decimal

@@ -212,7 +212,7 @@ Public Class RegistryClaimView
         If claimrow.Any Then
             Dim mar As CreditorRegistryDS.CreditorClaimRow = claimrow.First()
 
-            Dim nameq As String = StringUtils.CreditorQueueName2(mar._queue, mar._part, GetRegistryClaimViewState.IsBuilder, OBVEVO.Domain.Declension.Padezh.Imenitelny)
+            Dim nameq As String = StringUtils.CreditorQueueName2(mar._queue, mar._part, GetRegistryClaimViewState.IsBuilder, OBVEVO.Domain.Declension.Padezh.Nominative)
 
             ' If no part item is found, the title stays as the plain queue string.
             Dim qi As PartItem = GetQueueItem(mar)

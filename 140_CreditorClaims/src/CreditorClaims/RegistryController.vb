@@ -218,7 +218,7 @@ Namespace CreditorClaims
 					' For a physical debtor the full name is put into the genitive case. For other
 					' debtors the stored name is used as is.
 					Dim declension As OBVEVO.Domain.Declension.DeclensionFIOInfo = OBVEVO.Data.BO.DebtorDeclension.GetNameDeclension(OBVEVO.Data.BO.DeptorBO.GetById(procedureRow.deptor_id).Deptor(0))
-					context.DeptorName = GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(declension, OBVEVO.Domain.Declension.Padezh.Roditelny)
+					context.DeptorName = GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(declension, OBVEVO.Domain.Declension.Padezh.Genitive)
 				Else
 					context.DeptorName = OBVEVO.Data.BO.DeptorBO.GetDeptorName(procedureRow.deptor_id, Nothing, Nothing)
 				End If
@@ -420,11 +420,11 @@ Namespace CreditorClaims
 			Public Shared MoveToFourthQueue As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("MoveClaimToFourthQueue", "4-я очередь", String.Empty)
 			Public Shared MoveToFifthQueue As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("MoveClaimToFifthQueue", "5-я очередь", String.Empty)
 
-			Public Shared NewClaimQueue1 As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewClaim1", OBVEVO.Common.StringUtils.CreditorQueueName2(11, 0, False, OBVEVO.Domain.Declension.Padezh.Imenitelny))
-			Public Shared NewClaimQueue2 As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewClaim2", OBVEVO.Common.StringUtils.CreditorQueueName2(12, 0, False, OBVEVO.Domain.Declension.Padezh.Imenitelny))
-			Public Shared NewClaimQueue3 As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewClaim3", OBVEVO.Common.StringUtils.CreditorQueueName2(13, 0, False, OBVEVO.Domain.Declension.Padezh.Imenitelny))
-			Public Shared NewClaimQueue4 As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewClaim4", OBVEVO.Common.StringUtils.CreditorQueueName2(14, 0, False, OBVEVO.Domain.Declension.Padezh.Imenitelny))
-			Public Shared NewClaimQueue5 As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewClaim5", OBVEVO.Common.StringUtils.CreditorQueueName2(15, 0, False, OBVEVO.Domain.Declension.Padezh.Imenitelny))
+			Public Shared NewClaimQueue1 As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewClaim1", OBVEVO.Common.StringUtils.CreditorQueueName2(11, 0, False, OBVEVO.Domain.Declension.Padezh.Nominative))
+			Public Shared NewClaimQueue2 As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewClaim2", OBVEVO.Common.StringUtils.CreditorQueueName2(12, 0, False, OBVEVO.Domain.Declension.Padezh.Nominative))
+			Public Shared NewClaimQueue3 As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewClaim3", OBVEVO.Common.StringUtils.CreditorQueueName2(13, 0, False, OBVEVO.Domain.Declension.Padezh.Nominative))
+			Public Shared NewClaimQueue4 As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewClaim4", OBVEVO.Common.StringUtils.CreditorQueueName2(14, 0, False, OBVEVO.Domain.Declension.Padezh.Nominative))
+			Public Shared NewClaimQueue5 As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewClaim5", OBVEVO.Common.StringUtils.CreditorQueueName2(15, 0, False, OBVEVO.Domain.Declension.Padezh.Nominative))
 
 			Public Shared GridReport As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("GridReport", "Список требований", String.Empty)
 			Public Shared ExportHistoryList As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ExportExcelHistoryList", "Список погашений", String.Empty)

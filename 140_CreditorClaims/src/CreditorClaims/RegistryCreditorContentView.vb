@@ -231,7 +231,7 @@ Partial Public Class RegistryCreditorContentView
             ' Queue and part come from the first row, since all rows of a group share the same
             ' _queueString.
             Dim g As CreditorRegistryDS.CreditorRegistryRow = queuesOfTheGroup.First()
-            Dim queueStr As String = StringUtils.CreditorQueueName2(g.queue, g.part, Me.GetRegistryCreditorViewState.IsBuilder, Declension.Padezh.Imenitelny)
+            Dim queueStr As String = StringUtils.CreditorQueueName2(g.queue, g.part, Me.GetRegistryCreditorViewState.IsBuilder, OBVEVO.Domain.Declension.Padezh.Nominative)
             Dim total As PartItem = FindGroupTotalItem(g)
             ' Without a matching total the group keeps its original title.
             If total IsNot Nothing Then

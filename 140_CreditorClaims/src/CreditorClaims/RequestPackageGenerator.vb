@@ -177,7 +177,7 @@ Public Class RequestPackageGenerator
                 ' either aborts this file. A Nothing from Проанализировать leaves the name
                 ' undeclined. Both paths target the dative.
                 If declinable IsNot Nothing Then spouseFio = CType(IIf(declinable.ЯвляетсяФИО, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(request.SpouseFIO, Padezh.Dative, CBool(declinable.РодЧисло)),
-                                                           StringUtils.GetTextToPadezh(request.SpouseFIO, Padezh.Dative)), System.String)
+                                                           DeclensionUtils.GetTextToPadezh(request.SpouseFIO, Padezh.Dative)), System.String)
 
                 ' The name is split on single spaces, and empty parts from doubled spaces are
                 ' skipped. The result is the first part in full plus the first letters of the next
@@ -272,7 +272,7 @@ Public Class RequestPackageGenerator
             Dim spouseFio = request.SpouseFIO
             Dim declinable As Slepov.Russian.Morpher.IСклоняемое = New Slepov.Russian.Morpher.Склонятель().Проанализировать(request.SpouseFIO)
             If declinable IsNot Nothing Then spouseFio = CType(IIf(declinable.ЯвляетсяФИО, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(request.SpouseFIO, Padezh.Dative, CBool(declinable.РодЧисло)),
-                                                       StringUtils.GetTextToPadezh(request.SpouseFIO, Padezh.Dative)), System.String)
+                                                       DeclensionUtils.GetTextToPadezh(request.SpouseFIO, Padezh.Dative)), System.String)
 
             Dim fioParts = spouseFio.Split(CType(" ", Char))
             If fioParts.Length > 0 Then suffix.AppendFormat("{0}_", fioParts(0))

@@ -40,15 +40,15 @@ Namespace CreditorClaims
         ''' control document stores as is_female.
         ''' </summary>
         Public Shared Function FormatFullNameGenitive(ByVal spouse As Spouse) As String
-            Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Rodilniy, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
+            Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Genitive, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
         End Function
 
         Public Shared Function FormatFullNameDative(ByVal spouse As Spouse) As String
-            Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Tvoritelniy, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
+            Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Ablative, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
         End Function
 
         Public Shared Function FormatFullNameAccusative(ByVal spouse As Spouse) As String
-            Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Datelniy, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
+            Return ExclusionWordsName.GetFIOToPadezh(FormatFullName(spouse), Padezh.Dative, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
         End Function
 
         ''' <summary>
@@ -72,10 +72,10 @@ Namespace CreditorClaims
         End Function
 
         ''' <summary>
-        ''' The surname is declined with Padezh.Datelniy, while the initials are taken as they are.
+        ''' The surname is declined with Padezh.Dative, while the initials are taken as they are.
         ''' </summary>
         Public Shared Function FormatLastNameWithInitials(ByVal spouse As Spouse) As String
-            Dim lastName As String = ExclusionWordsName.GetLastNameToPadezh(spouse.LastName, Padezh.Datelniy, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
+            Dim lastName As String = ExclusionWordsName.GetLastNameToPadezh(spouse.LastName, Padezh.Dative, Not StringUtils.GetGenderByMiddleName(spouse.MiddleName))
             ' FirstName must not be Nothing here, because it is trimmed before the empty check.
             Dim firstInitial As String = If(String.IsNullOrEmpty(spouse.FirstName.Trim()), String.Empty, spouse.FirstName.Trim().Substring(0, 1) & ".")
             Dim middleInitial As String = String.Empty

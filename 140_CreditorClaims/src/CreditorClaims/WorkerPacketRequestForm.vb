@@ -545,7 +545,7 @@ Public Class WorkerPacketRequestForm
                                 If toName.StartsWith("ИП ") OrElse toName.StartsWith("ООО ") OrElse toName.StartsWith("ПАО ") Then
                                     isFio = False
                                 End If
-                                newData.ToName = If(isFio, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(toName, Padezh.Dative, isMan), StringUtils.GetTextToPadezh(toName, Padezh.Dative))
+                                newData.ToName = If(isFio, MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(toName, Padezh.Dative, isMan), DeclensionUtils.GetTextToPadezh(toName, Padezh.Dative))
                             End If
                         End If
                     Else
@@ -745,7 +745,7 @@ Public Class WorkerPacketRequestForm
                                                            .FirstName = worker.firstname,
                                                            .MiddleName = worker.middlename,
                                                            .Position = worker.position,
-                                                           .PositionGenetive = StringUtils.GetTextToPadezh(worker.position, Padezh.Genitive),
+                                                           .PositionGenetive = DeclensionUtils.GetTextToPadezh(worker.position, Padezh.Genitive),
                                                            .FullNameGenetive = MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(fullname.ToString(), Padezh.Genitive, Not worker.sex),
                                                            .FullNameDative = MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(fullname.ToString(), Padezh.Dative, Not worker.sex),
                                                            .Address = address}

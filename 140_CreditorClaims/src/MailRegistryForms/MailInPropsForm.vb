@@ -1449,7 +1449,7 @@ Public Class MailInPropsForm
             Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.BankRequest
                 txtMeasureText.Text = "представлены сведения об открытых/закрытых счетах должника. Остаток денежных средств на счетах должника на дату запроса составляет____ руб. Выписки по банковским счетам (не) предоставлены."
             Case DBCommon.RequestTypeEnum.CreditorClaim
-                Dim senderGenitive As String = StringUtils.GetTextToPadezh(linkSender.txtText.Text, OBVEVO.Domain.Declension.Padezh.Roditelny)
+                Dim senderGenitive As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(linkSender.txtText.Text, OBVEVO.Domain.Declension.Padezh.Genitive)
                 txtMeasureText.Text = String.Format("получено заявление о включении в реестр требований кредиторов от {0}", senderGenitive)
             Case Else
                 If _isReply Then

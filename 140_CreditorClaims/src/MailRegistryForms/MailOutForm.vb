@@ -860,7 +860,7 @@ Public Class MailOutForm
     End Function
 
     Private Function FormatReportStringDeclined(documentName As String, senderName As String) As String
-        Return String.Format("получено {0} от {1}", documentName, StringUtils.GetTextToPadezh(senderName, Padezh.Ot))
+        Return String.Format("получено {0} от {1}", documentName, GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(senderName, Padezh.Genitive))
     End Function
 
     Private Function FormatReportStringFrom(documentName As String, senderName As String) As String

@@ -223,9 +223,9 @@ Public Class MailPropertiesForm
             recipientName = GetContactName(contact)
             ' The second address is preferred when it has text; otherwise the first is used.
             If contact.Isa_address2Null = False AndAlso contact.a_address2.Length > 0 Then
-                address = StringUtils.Address(contact.post_index2, contact.region2, contact.city2, contact.a_address2, AddressForm.LegalAddress)
+                address = StringUtils.Address(contact.post_index2, contact.region2, contact.city2, contact.a_address2, AddressForm.Full)
             Else
-                address = StringUtils.Address(contact.post_index, contact.region1, contact.city, contact.a_address, AddressForm.LegalAddress)
+                address = StringUtils.Address(contact.post_index, contact.region1, contact.city, contact.a_address, AddressForm.Full)
             End If
         ElseIf TypeOf row Is DeptorDS.DeptorRow Then
             Dim debtor As DeptorDS.DeptorRow = row
@@ -233,9 +233,9 @@ Public Class MailPropertiesForm
             recipientName = debtor.fullname
 
             If debtor.Isa_address2Null = False AndAlso debtor.a_address2.Length > 0 Then
-                address = StringUtils.Address(debtor.post_index2, debtor.region2, debtor.city2, debtor.a_address2, AddressForm.LegalAddress)
+                address = StringUtils.Address(debtor.post_index2, debtor.region2, debtor.city2, debtor.a_address2, AddressForm.Full)
             Else
-                address = StringUtils.Address(debtor.post_index, debtor.region1, debtor.city, debtor.a_address, AddressForm.LegalAddress)
+                address = StringUtils.Address(debtor.post_index, debtor.region1, debtor.city, debtor.a_address, AddressForm.Full)
             End If
         End If
         address = address.Replace(", , ", ", ")

@@ -7,24 +7,49 @@ Imports OBVEVO.Domain.Logs
 ''' </summary>
 Public Class LogsController
 
-    Private ReadOnly _pending As New List(Of Tuple(Of String, LogInfo))
+    Private ReadOnly _logs As LogsDS
 
-    ''' <summary>Notes an action on a row (its table and the value of its first Guid column) for SaveLogsToDB.</summary>
-    Public Sub AddLogsToRow(ByVal row As DataRow, ByVal action As String, ByVal description As String, ByVal userId As Guid, ByVal manProcId As Guid)
-        Dim key As DataColumn = If(row.Table.PrimaryKey.FirstOrDefault(), row.Table.Columns.Cast(Of DataColumn)().FirstOrDefault(Function(c) c.DataType Is GetType(Guid)))
-        Dim recordId As Guid = If(key Is Nothing OrElse row.IsNull(key), Guid.Empty, CType(row(key), Guid))
-        _pending.Add(Tuple.Create(If(action, String.Empty).Trim(), New LogInfo() With {
-            .ManProcId = manProcId, .UserId = userId, .RecordId = recordId, .RecordDate = Date.Now,
-            .Description = If(description, String.Empty), .TableName = row.Table.TableName}))
+    Public Sub New()
+        Me.New(New LogsDS())
     End Sub
 
-    ''' <summary>Writes the entries gathered by AddLogsToRow (in the transaction given) and forgets them.</summary>
-    Public Sub SaveLogsToDB(ByVal transaction As IDbTransaction)
-        For Each entry As Tuple(Of String, LogInfo) In _pending
-            Dim info As LogInfo = entry.Item2
-            Write(transaction, info.ManProcId, info.UserId, entry.Item1, String.Empty, info.Description, info.TableName, info.RecordId, Guid.Empty, info.RecordDate, Nothing)
+    ''' <summary>A controller gathering its entries into the given journal rows (logs.Logs), which the caller can count.</summary>
+    Public Sub New(ByVal logs As LogsDS)
+        _logs = logs
+    End Sub
+
+    ''' <summary>
+    ''' Notes an action on a row (its table and the value of its first Guid column) for SaveLogsToDB;
+    ''' creditorClaims or builderClaims name the section, the creditors' or the dwellings' registry.
+    ''' </summary>
+    Public Sub AddLogsToRow(ByVal row As DataRow, ByVal action As String, ByVal description As String, ByVal userId As Guid, ByVal manProcId As Guid, Optional ByVal creditorClaims As Boolean = False, Optional ByVal builderClaims As Boolean = False)
+        Dim key As DataColumn = If(row.Table.PrimaryKey.FirstOrDefault(), row.Table.Columns.Cast(Of DataColumn)().FirstOrDefault(Function(c) c.DataType Is GetType(Guid)))
+        Dim recordId As Guid = If(key Is Nothing OrElse row.IsNull(key), Guid.Empty, CType(row(key), Guid))
+        Dim section As String = If(creditorClaims, SectionType.CreditorClaims.GetDatabaseValue(), If(builderClaims, SectionType.BuilderCreditorClaims.GetDatabaseValue(), String.Empty))
+        AddLogsToRow(row.Table.TableName, section, recordId, description, action, userId, manProcId)
+    End Sub
+
+    ''' <summary>Notes an action (actEvent) in a section on a record of a table, with its description, for SaveLogsToDB.</summary>
+    Public Sub AddLogsToRow(ByVal tableName As String, ByVal nameSection As String, ByVal recordId As Guid, ByVal description As String, ByVal actEvent As String, ByVal userId As Guid, ByVal manProcId As Guid)
+        Dim entry As LogsDS.LogsRow = _logs.Logs.NewLogsRow()
+        entry.log_id = Guid.NewGuid()
+        entry.manproc_id = manProcId
+        entry.user_id = userId
+        entry.act_event = If(actEvent, String.Empty).Trim()
+        entry.name_section = If(nameSection, String.Empty)
+        entry.description = If(description, String.Empty)
+        entry.table_name = tableName
+        entry.record_id = recordId
+        entry.date_change = Date.Now
+        _logs.Logs.AddLogsRow(entry)
+    End Sub
+
+    ''' <summary>Writes the entries gathered by AddLogsToRow and not yet written (in the transaction given).</summary>
+    Public Sub SaveLogsToDB(Optional ByVal transaction As IDbTransaction = Nothing)
+        For Each entry As LogsDS.LogsRow In _logs.Logs.Where(Function(r) r.RowState = DataRowState.Added).ToList()
+            Write(transaction, entry.manproc_id, entry.user_id, entry.act_event, entry.name_section, entry.description, entry.table_name, entry.record_id, Guid.Empty, entry.date_change, Nothing)
+            entry.AcceptChanges()
         Next
-        _pending.Clear()
     End Sub
 
     ''' <summary>Adds an entry: what was done (actEvent) in which section, described, to which record, with which document and file.</summary>

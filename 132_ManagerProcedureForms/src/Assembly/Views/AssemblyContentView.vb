@@ -706,7 +706,7 @@ Namespace Assembly.Views
         Function GetFIOCommCreditorVP(json As String) As String Implements IAssembly.GetFIOCommCreditorVP
             _log.Warn("AssemblyContentView - начали IAssembly.GetFIOCommCreditorVP")
             ' Returns the text declined into the instrumental case.
-            Dim res As String = StringUtils.GetTextToPadezh(json, Declension.Padezh.Tvoritelniy)
+            Dim res As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(json, OBVEVO.Domain.Declension.Padezh.Ablative)
             Return res
         End Function
 

@@ -780,7 +780,7 @@ Namespace App.Hashing
 
         Public Function GetFIOCommCreditorVP(val As String) As String Implements IAssembly.GetFIOCommCreditorVP
             Log.Warn("AssemblyContentView - начали IAssembly.GetFIOCommCreditorVP")
-            Return StringUtils.GetTextToPadezh(val, Padezh.ВП)
+            Return GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(val, Padezh.Accusative)
         End Function
 
         Public Function GetCountWorker() As String Implements IAssembly.GetCountWorker

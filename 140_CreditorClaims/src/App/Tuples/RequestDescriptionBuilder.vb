@@ -123,10 +123,10 @@ Public Class RequestDescriptionBuilder
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_ConclusionOfTreatyOfAssignmentOfRightOfClaim
             Return String.Format("Направлен запрос об имеющихся у должника исключительных правах на результаты " &
                        "интеллектуальной деятельности в {0}",
-                       StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+                       GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
 
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_ClosureAccount
-            Return String.Format("Направлен запрос в {0} о наличии денежных средств на счете", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+            Return String.Format("Направлен запрос в {0} о наличии денежных средств на счете", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
 
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestToHeadClearance
             Dim result As String
@@ -148,10 +148,10 @@ Public Class RequestDescriptionBuilder
                         "иных ценностей конкурсному управляющему на основании абз. 2 п. 2 ст. 126 Федерального " &
                         "закона «О несостоятельности (банкротстве)» от 26.10.2002 г. № 127-ФЗ."
             Else
-               ' When no listed procedure matches, the name is passed with Padezh.Нет and appended
+               ' When no listed procedure matches, the name is passed with Padezh.Nominative and appended
                ' after the fixed text.
                result = String.Format("Направлен запрос об имеющемся имуществе должника руководителю должника {0}",
-                                      StringUtils.GetTextToPadezh(creditorName, Padezh.Нет))
+                                      GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.Nominative))
             End If
 
             Return result
@@ -171,11 +171,11 @@ Public Class RequestDescriptionBuilder
 
          Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Pawnshop 'Запрос в ломбард
             Return "Направлен запрос о заключенных договорах займа и договорах хранения вещей в отношении " & _
-                   String.Format("должника в {0}", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+                   String.Format("должника в {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
 
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestForPayments 'Запрос о пособиях по безработице
             Return "Направлен запрос о предоставлении сведений о выплате должнику пособия по безработице " & _
-            String.Format("в {0}.", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+            String.Format("в {0}.", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
 
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestForLeaseAgreement 'Договоры аренды
             ' Only Spouse and Former switch to the spouse sentence. Combined values get the plain
@@ -186,19 +186,19 @@ Public Class RequestDescriptionBuilder
                Return Me.CreateRequestMessageForSpouse(creditorName, isFemale, spouseType)
             End If
             Return "Направлен запрос о заключенных в отношении должника договорах аренды имущества " & _
-            String.Format("в {0}.", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+            String.Format("в {0}.", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
 
          Case OBVEVO.Domain.PacketRequest.RequestTypeEnum.Employer 'Запрос работодателю
             Return "Направлен запрос о размере, порядке и сроках выплаты заработной платы должнику - " & _
-            String.Format(" {0} (работодатель должника).", StringUtils.GetTextToPadezh(creditorName, Padezh.Дательный))
+            String.Format(" {0} (работодатель должника).", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.Dative))
 
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_SendRequestToKDHZeniBumagi 'Ценные бумаги
             Return "Направлен запрос об оказанных должнику услугах по хранению сертификатов ценных бумаг " & _
-                            String.Format("или учету и переходу прав на ценные бумаги в {0}.", StringUtils.GetTextToPadezh(creditorName, Padezh.Дательный))
+                            String.Format("или учету и переходу прав на ценные бумаги в {0}.", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.Dative))
 
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_RequestInSRCN 'Реестр акционеров
             Return String.Format("Направлен запрос о предоставлении выписки из реестра акционеров в {0}.",
-                                 StringUtils.GetTextToPadezh(creditorName, Padezh.Дательный))
+                                 GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.Dative))
 
          Case DBCommon.RequestTypeEnum.Undefined
             Return CreateDefaultMessage(creditorName, creditorAdress, efrsbFormat)
@@ -219,7 +219,7 @@ Public Class RequestDescriptionBuilder
                ' A personal name is declined to the dative and follows the text directly. Any
                ' other name is kept as typed after "в".
                If isFIO Then
-                  Dim fioResult As String = GetFIOToPadezh(creditorName, Padezh.Дательный, isMALE)
+                  Dim fioResult As String = GetFIOToPadezh(creditorName, Padezh.Dative, isMALE)
                   Return $"Направлено {sbResult.ToString()} {fioResult}"
                Else
                   Return $"Направлено {sbResult.ToString()} в {creditorName}"
@@ -254,7 +254,7 @@ Public Class RequestDescriptionBuilder
                If AutoInsurersUnionNames.Any(Function(name) name = creditorName.ToLower()) Then
                   message &= String.Format(" в {0}", creditorName)
                Else
-                  message &= String.Format(" в {0}", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+                  message &= String.Format(" в {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
                End If
 
             End If
@@ -266,20 +266,20 @@ Public Class RequestDescriptionBuilder
             ' isFemale gives "об имеющемся имуществе бывшей супруги должника".
             Dim message As String = String.Format("Направлен запрос об имеющемся имуществе {0}должника", If(spouseType = SpouseRelation.None, String.Empty, CreateRequestMessageForSpouseType(isFemale, spouseType) & " "))
             If Not String.IsNullOrEmpty(creditorName.Trim()) Then
-               message &= String.Format(" в {0}", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+               message &= String.Format(" в {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
             End If
             Return message
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_Notifcation_RR
             Dim message As String = String.Format("Направлено уведомление об имеющемся имуществе {0}должника", If(spouseType = SpouseRelation.None, String.Empty, CreateRequestMessageForSpouseType(isFemale, spouseType) & " "))
             If Not String.IsNullOrEmpty(creditorName.Trim()) Then
-               message &= String.Format(" в {0}", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+               message &= String.Format(" в {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
             End If
             Return message
          Case DBCommon.RequestTypeEnum.SendRequestInReestr
             If spouseType = SpouseRelation.None Then
                Dim message As String = "Направлен запрос об имеющемся имуществе должника"
                If Not String.IsNullOrEmpty(creditorName.Trim()) Then
-                  message &= String.Format(" в {0}", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+                  message &= String.Format(" в {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
                End If
                Return message
             Else
@@ -290,7 +290,7 @@ Public Class RequestDescriptionBuilder
                If String.IsNullOrEmpty(creditorName.Trim()) Then
                   message &= " в ______________"
                Else
-                  message &= String.Format(" в {0}", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+                  message &= String.Format(" в {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
                End If
 
                ' Example: Spouse, not female, ends "... по супругу должника". Former, female, ends
@@ -300,7 +300,7 @@ Public Class RequestDescriptionBuilder
             End If
 
          Case DBCommon.RequestTypeEnum.MPU_CreditorClaim_ObjectionsToClaimOfCreditor 'Возражения
-            Dim crName = StringUtils.GetTextToPadezh(creditorName, Padezh.Дательный)
+            Dim crName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.Dative)
             ' The declined name opens the sentence in the dative, and the verb is plural to agree
             ' with "возражения".
             Return $"{crName} направлены " &
@@ -318,7 +318,7 @@ Public Class RequestDescriptionBuilder
 
             Dim message As String = String.Format("Направлен запрос об имеющемся имуществе должника")
             If Not String.IsNullOrEmpty(creditorName.Trim()) Then
-               message &= String.Format(" в {0}", StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный))
+               message &= String.Format(" в {0}", GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition))
             End If
             Return message
 
@@ -361,8 +361,8 @@ Public Class RequestDescriptionBuilder
             _creditorAdress = _creditorAdress.Substring(0, 1).ToLower() + _creditorAdress.Substring(1, _creditorAdress.Length - 1)
          End If
 
-         Dim name1 = StringUtils.GetTextToPadezh(creditorName, Padezh.Именительный)
-         Dim name3 = StringUtils.GetTextToPadezh(creditorName, Padezh.Дательный)
+         Dim name1 = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.Nominative)
+         Dim name3 = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.Dative)
 
          ' This check uses the untrimmed text. For dismissal wording the verb comes first, and
          ' every occurrence of the nominative name inside the text is replaced with its dative
@@ -381,7 +381,7 @@ Public Class RequestDescriptionBuilder
                If creditorName.ToLower().Contains("индивидуальный предприниматель") Then
                   Dim temp As String = creditorName.Replace("индивидуальный предприниматель", "").Replace("Индивидуальный предприниматель", "")
                   Dim result As String = "Индивидуальному предпринимателю"
-                  Return String.Format("{0} {1} {2} {3}", result, StringUtils.GetTextToPadezh(temp, Padezh.Дательный), _creditorAdress, prefix)
+                  Return String.Format("{0} {1} {2} {3}", result, GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(temp, Padezh.Dative), _creditorAdress, prefix)
                End If
                Return String.Format("{0} {1} {2}", name3, prefix, _creditorAdress)
             End If
@@ -404,7 +404,7 @@ Public Class RequestDescriptionBuilder
       ' Example: Spouse, not female, gives "Направлен запрос в <name> об имеющемся имуществе
       ' супруга должника с целью выявления имущества должника, находящегося в совместной
       ' собственности с супругом".
-      Return "Направлен запрос в " & StringUtils.GetTextToPadezh(creditorName, Padezh.Предложный) &
+      Return "Направлен запрос в " & GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(creditorName, Padezh.PrepositionalNoPreposition) &
              String.Format(" об имеющемся имуществе {0} должника с целью выявления имущества должника, ",
                            CreateRequestMessageForSpouseType(isFemale, spouseType)) &
              String.Format("находящегося в совместной собственности с {0}",
