@@ -264,7 +264,7 @@ Public Class MailInPropsForm
             End If
         End If
         ' Default sender lookup until a document type is chosen. A type change rebuilds it.
-        linkSender.Init(New LookupSettings("Выбор отправителя", LSuiteFilters.CCD, TypeLookup.Simple), False)
+        linkSender.Init(New LookupSettings("Выбор отправителя", LSuiteFilters.CCD, TypeLookup.Lookup), False)
         If Common.g_IsEnterprise Then
             _projectGroup = GARTARO.Data.CS.UserPermission.ProjectGroupController.Instance.GetByManProcId(_manProcId)
         End If
@@ -1069,7 +1069,7 @@ Public Class MailInPropsForm
                 vehicleDialog.ShowDialog(Me)
             Case 3
                 Me.Hide()
-                Dim groupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.BankAccounts)
+                Dim groupId As Guid = DBCommon.GetGuid(DBCommon.SystemItemGroups.BankDepositeAccounts)
                 Dim senderName As String = linkSender.txtText.Text
                 Dim itemDialog As New ItemEditForm(Guid.Empty, groupId, _manProcId, senderName, True, False)
                 itemDialog.ShowDialog(Me)
@@ -1132,13 +1132,13 @@ Public Class MailInPropsForm
         ' use the general filter set.
         Select Case requestType
             Case 1
-                senderLookup = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Simple)
+                senderLookup = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Lookup)
             Case 2
-                senderLookup = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Simple)
+                senderLookup = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Lookup)
             Case 3
-                senderLookup = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsBank, LFilters.Contacts}, TypeLookup.Simple)
+                senderLookup = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsBank, LFilters.Contacts}, TypeLookup.Lookup)
             Case Else
-                senderLookup = New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Simple)
+                senderLookup = New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Lookup)
         End Select
         linkSender.Init(senderLookup, False)
         UpdateEmptyReplyButtonText()

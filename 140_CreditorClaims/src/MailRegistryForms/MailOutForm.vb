@@ -178,7 +178,7 @@ Public Class MailOutForm
             End If
         End If
 
-        linkRecipient.Init(New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Ordinary), False)
+        linkRecipient.Init(New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Lookup), False)
 
         _generatorMeasureText = New App.Tuples.RequestDescriptionBuilder(_procedureId, _pParentId)
 
@@ -800,7 +800,7 @@ Public Class MailOutForm
         Dim mailInRow As MailDS.MailInRow
         Dim creditorClaim As CreditorRegistryDS.CreditorClaimRow
 
-        If comboTypeRequest.SelectedValue = RequestTypeEnum.ObjectionToClaim AndAlso _isReply Then
+        If comboTypeRequest.SelectedValue = DBCommon.RequestTypeEnum.MPU_CreditorClaim_ObjectionsToClaimOfCreditor AndAlso _isReply Then
             mailInRow = _mail_outDS.MailIn.FirstOrDefault(Function(r) r.mail_id = _envelope.reply_id)
 
             If mailInRow IsNot Nothing AndAlso Not mailInRow.Isclaim_idNull Then
@@ -1232,16 +1232,16 @@ Public Class MailOutForm
         Dim recipientSettings As LookupSettings
         Select Case docTypeI
             Case 1
-                recipientSettings = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Ordinary)
+                recipientSettings = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Lookup)
                 Exit Select
             Case 2
-                recipientSettings = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Ordinary)
+                recipientSettings = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Lookup)
                 Exit Select
             Case 3
-                recipientSettings = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsBank, LFilters.Contacts}, TypeLookup.Ordinary)
+                recipientSettings = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsBank, LFilters.Contacts}, TypeLookup.Lookup)
                 Exit Select
             Case Else
-                recipientSettings = New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Ordinary)
+                recipientSettings = New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Lookup)
                 Exit Select
         End Select
         linkRecipient.Init(recipientSettings, False)

@@ -63,7 +63,7 @@ Public Class MailPropertiesForm
             End If
         End If
 
-        linkRecipient.Init(New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Common), False)
+        linkRecipient.Init(New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Lookup), False)
 
         If Global.OBVEVO.Common.Common.g_IsEnterprise Then
             ' Loaded only in enterprise mode, the only mode whose permission checks use it.

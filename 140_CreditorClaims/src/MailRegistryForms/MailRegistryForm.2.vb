@@ -173,9 +173,9 @@ Partial Public Class MailRegistryForm
         Get
             If _noReturnLabels Is Nothing Then
                 _noReturnLabels = New Dictionary(Of CommonLib.ReturnOption, String) From {
-                    {CommonLib.ReturnOption.ByDefault, "По умолчанию"},
-                    {CommonLib.ReturnOption.NotReturnable, "Возврату не подлежат"},
-                    {CommonLib.ReturnOption.Returnable, "Возврату подлежат"}}
+                    {CommonLib.ReturnOption.None, "По умолчанию"},
+                    {CommonLib.ReturnOption.NoReturn, "Возврату не подлежат"},
+                    {CommonLib.ReturnOption.[Return], "Возврату подлежат"}}
             End If
             Return _noReturnLabels
         End Get

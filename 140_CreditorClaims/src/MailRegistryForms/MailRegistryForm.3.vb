@@ -54,7 +54,7 @@ Namespace MailRegistryForms
 
             cmbNoReturn.DataSource = New BindingSource(NoReturnTypes, Nothing)
 
-            cmbNoReturn.SelectedValue = CType(_currentRegistryRow.no_return, ReturnOption)
+            cmbNoReturn.SelectedValue = CType(_currentRegistryRow.no_return, PostalMailHelper.ReturnOption)
 
             ' Must follow the selection so the read-only box shows the chosen option's text.
             txtNoReturnReadonly.Text = cmbNoReturn.Text
@@ -101,7 +101,7 @@ Namespace MailRegistryForms
             ' Notice type and no-return views are refreshed only while the registry has no Russian
             ' Post id.
             If _currentRegistryRow.Isrussian_post_idNull OrElse String.IsNullOrEmpty(_currentRegistryRow.russian_post_id) Then
-                Dim mailType As MailCategory = GetSelectedMailType()
+                Dim mailType As PostalMailHelper.MailCategory = GetSelectedMailType()
                 UpdateNoticeTypeView(mailType)
                 UpdateNoReturnView(mailType)
             End If
@@ -517,7 +517,7 @@ Namespace MailRegistryForms
         End Function
 
         Private Function ValidateRecipientAddresses() As Boolean
-            Dim mailType As MailCategory
+            Dim mailType As PostalMailHelper.MailCategory
             For Each row As MailOutDS.MailOutRow In NotDeletedIncludedMail
                 mailType = GetSelectedMailType()
                 If Not IsEnvelopeAllowed(row, mailType) Then
@@ -614,19 +614,19 @@ Namespace MailRegistryForms
                 ' SaveRegistry does not throw, so this runs after any save attempt. Mail types
                 ' other than these three send no statistics.
                 Select Case GetSelectedMailType()
-                    Case MailCategory.PremiumOrderedLetter
+                    Case PostalMailHelper.MailCategory.PremiumOrderedLetter
                         ' [UsageStatisticTracker] Premium Ordered letter created/modified
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
                                                                                              Interop.Datamart.DMStatisticSections.
                                                                                                  PremiumOrderedLetter)
-                    Case MailCategory.SimpleParcel
+                    Case PostalMailHelper.MailCategory.SimpleParcel
                         ' [UsageStatisticTracker] Simple parcel created/modified
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
                                                                                              Interop.Datamart.DMStatisticSections.
                                                                                                  SimpleParcel)
-                    Case MailCategory.OrderedParcel
+                    Case PostalMailHelper.MailCategory.OrderedParcel
                         ' [UsageStatisticTracker] Ordered parcel created/modified
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
@@ -668,7 +668,7 @@ Namespace MailRegistryForms
                 ' The payment type becomes the default for the next registry.
                 Settings.Instance.AMailRegistryTypePayment = _currentRegistryRow.type_payment
 
-                Dim mailType As MailCategory = GetSelectedMailType()
+                Dim mailType As PostalMailHelper.MailCategory = GetSelectedMailType()
                 DBCommon.SetDbValue(_currentRegistryRow, NameOf(_currentRegistryRow.mail_type), CStr(CShort(mailType)), CType(11, DBCommon.DBTypeEnum))
 
                 ' "MULTIPLE" stores a null envelope type and leaves the saved default unchanged.

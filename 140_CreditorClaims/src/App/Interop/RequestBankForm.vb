@@ -180,7 +180,7 @@ Public Class RequestBankForm
         Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.GetLastMailOutNumber
         Dim LastNumber As String
         Try
-            Dim timeProvider As OBVEVO.Common.ITimeProvider = New OBVEVO.Common.SimpleTimeProvider()
+            Dim timeProvider As OBVEVO.Common.CS.ITimeProvider = New OBVEVO.Common.CS.SimpleTimeProvider()
             LastNumber = New JavaScriptSerializer().Serialize(New With {
                           Key .maxNumber = MailOutBO.GetNextMailNumberSimply(_manProcId) - 1,
                           Key .proccedureMail = MailOutBO.GetCountMail(_manProcId),
@@ -304,8 +304,8 @@ Public Class RequestBankForm
                     OBVEVO.Data.LogsController.AddInfoToLogAboutGenerationDocument(AMAState.ManProcId,
                      CreditorClaims.WorkspaceState.CurrentUser?.Id,
                      String.Format("Пакет_запросов_в_банк_для_{0}", CreditorClaims.PathHelper2.ReplaceInvalidFileNameChars(_debtorName, "_"c)),
-                     Path.GetDirectoryName(fileNames.FirstOrDefault), Nothing, OBVEVO.Domain.Logs.ActionType.Created,
-                     OBVEVO.Domain.Logs.SectionType.Processing,
+                     Path.GetDirectoryName(fileNames.FirstOrDefault), Nothing, OBVEVO.Domain.Logs.ActionType.CreateRecord,
+                     OBVEVO.Domain.Logs.SectionType.Mails,
                      "Document")
                 Catch ex As Exception
                     statusOk = False
