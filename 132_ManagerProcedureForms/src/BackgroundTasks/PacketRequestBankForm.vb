@@ -748,7 +748,7 @@ Namespace BackgroundTasks
 
         Private Function GetProcedureModel() As Object
             Dim currentManagerProcedureId As Guid = Me.managerProcedureId
-            Dim info = ManagerProcedureController.GetManagerProcedureInfo(currentManagerProcedureId)
+            Dim info = OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(currentManagerProcedureId)
             Return info
         End Function
 

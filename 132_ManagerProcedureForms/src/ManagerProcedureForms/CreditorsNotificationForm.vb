@@ -929,7 +929,7 @@ Partial Public Class CreditorsNotificationForm
         Dim result = New CreditorsNotificationContentModel With {
                 .DebtorInfo = OBVEVO.Data.BO.DeptorBO.GetDebtorInfo(_deptorId),
                 .ManagerInfo = OBVEVO.Data.BO.ManagerBO.GetManagerInfo(_managerId),
-                .ProcedureInfo = OBVEVO.Data.ManagerProcedure.Controllers.ManagerProcedureController.GetManagerProcedureInfo(_manProcId),
+                .ProcedureInfo = OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(_manProcId),
                 .AcceptApplicationDate = If(IsDBNull(ManProcRowCache("declaration_date")), String.Empty, DBCommon.StringDBValue(ManProcRowCache, "declaration_date", DBCommon.DBTypeEnum.[Date])),
                 .PublishInfo = New PublishInfo With {
                     .Number = If(ManProcRowCache.Isnewspaper_noNull(), String.Empty, ManProcRowCache.newspaper_no),

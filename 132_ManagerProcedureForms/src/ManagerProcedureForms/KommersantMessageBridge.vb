@@ -251,7 +251,7 @@ Public Class KommersantMessageBridge
             Dim manager As OBVEVO.Domain.Manager.ManagerData.ManagerFullInfo = ManagerBO.GetManagerInfo(mpdr.manager_id)
             Dim debtor As OBVEVO.Domain.Debtor.DebtorData.DebtorFullInfo = DeptorBO.GetDebtorInfo(mpdr.deptor_id)
             Dim manProcedure As OBVEVO.Domain.ManagerProcedure.ManagerProcedureInfo =
-                OBVEVO.Data.ManagerProcedure.Controllers.ManagerProcedureController.GetManagerProcedureInfo(manProcId)
+                OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(manProcId)
 
             applicationKommersantModel = New KommersantMessages.Models.ApplicationKommersantModel With {
                 .Debtor = debtor,

@@ -1437,7 +1437,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Private Function GetProcedureInfo() As ManagerProcedureInfo
-            Return ManagerProcedureController.GetManagerProcedureInfo(_manProcId)
+            Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(_manProcId)
         End Function
 
         ''' <summary>

@@ -1487,7 +1487,7 @@ Partial Public Class PacketRequestForm
     End Function
 
     Private Function GetProcedureInfo() As Object
-        Return ManagerProcedureController.GetManagerProcedureInfo(_requestLink)
+        Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(_requestLink)
     End Function
 
     Private Function GetControlPersonInfo() As ArrayList

@@ -815,7 +815,7 @@ Partial Public Class WorkersPacketRequestForm
     End Function
 
     Private Function getProcedureInfo()
-        Return ManagerProcedure.Controllers.ManagerProcedureController.GetManagerProcedureInfo(managerProcId)
+        Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(managerProcId)
     End Function
 
     Private Function getManagerId() As Guid

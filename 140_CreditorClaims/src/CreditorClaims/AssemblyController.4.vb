@@ -176,7 +176,7 @@ Namespace ManagerProcedureForms
         Public Function BuildArchiveFileName() As String
 
             Dim debtor = BO.DeptorBO.GetDebtorInfo(AMAState.DebtorID)
-            Dim frmdata = OBVEVO.Data.ManagerProcedure.Controllers.ManagerProcedureController.GetManagerProcedureInfo(AMAState.ManProcId)
+            Dim frmdata = OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(AMAState.ManProcId)
 
             Dim strNotification As String = "Уведомление_о_собрании_кредиторов"
 

@@ -223,7 +223,7 @@ Partial Public Class CreditorsNotificationForm
         Dim view = New CreditorsNotificationContentModel With {
             .DebtorInfo = DeptorBO.GetDebtorInfo(_deptorId),
             .ManagerInfo = ManagerBO.GetManagerInfo(_managerId),
-            .ProcedureInfo = ManagerProcedureController.GetManagerProcedureInfo(Me._procId),
+            .ProcedureInfo = OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(Me._procId),
             .AcceptApplicationDate = If(IsDBNull(ManProcRowCache("declaration_date")), String.Empty, DBCommon.StringDBValue(ManProcRowCache, "declaration_date", DBCommon.DBTypeEnum.Date)),
             .PublishInfo = New PublishInfo With {
                .Number = If(ManProcRowCache.Isnewspaper_noNull(), String.Empty, ManProcRowCache.newspaper_no),

@@ -284,7 +284,7 @@ Namespace CreditorClaims
             If Not ProcedureInfo Is Nothing Then
                 Dim managerInfo = BO.ManagerBO.GetManagerInfo(ProcedureInfo.manager_id)
                 Dim deptorInfo = BO.DeptorBO.GetDebtorInfo(ProcedureInfo.deptor_id)
-                Dim managerProcedureInfo = ManagerProcedureController.GetManagerProcedureInfo(mpId)
+                Dim managerProcedureInfo = OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(mpId)
                 application = New ApplicationKommersantModel With {.Debtor = deptorInfo, .Manager = managerInfo, .ManagerProcedure = managerProcedureInfo}
             End If
             Return application

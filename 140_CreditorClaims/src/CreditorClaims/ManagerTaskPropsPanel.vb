@@ -1631,7 +1631,7 @@ Namespace CreditorClaims
         End Function
 
         Private Function GetProcedureInfo() As ManagerProcedureInfo
-            Return OBVEVO.Data.ManagerProcedure.Controllers.ManagerProcedureController.GetManagerProcedureInfo(Me.managProcId)
+            Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(Me.managProcId)
         End Function
 
         Private Function GetBankRequestContentModel() As BankRequestContentModel

@@ -1532,7 +1532,7 @@ Partial Public Class PacketRequestForm
     End Function
 
     Private Function GetProcedureInfo() As Object
-        Return OBVEVO.Data.ManagerProcedure.Controllers.ManagerProcedureController.GetManagerProcedureInfo(_man_proc_id)
+        Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(_man_proc_id)
     End Function
 
     ''' <summary>

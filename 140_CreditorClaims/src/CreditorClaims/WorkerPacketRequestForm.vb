@@ -768,7 +768,7 @@ Public Class WorkerPacketRequestForm
     End Function
 
     Private Function GetProcedureInfo()
-        Return ManagerProcedureController.GetManagerProcedureInfo(Me._manProcId)
+        Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(Me._manProcId)
     End Function
 
     Private Function GetManagerId() As Guid

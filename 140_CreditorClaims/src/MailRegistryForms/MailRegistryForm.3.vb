@@ -336,7 +336,7 @@ Namespace MailRegistryForms
         ''' </summary>
         Private Sub OnSendDateLeave(sender As Object, e As EventArgs) Handles mtbSendDate.TextChanged
             If _currentRegistryRow IsNot Nothing Then
-                If ValidationContext.DateIsValid(mtbSendDate) Then
+                If OBVEVO.Common.Validation.ValidationContext.DateIsValid(mtbSendDate) Then
                     DBCommon.SetDbValue(_currentRegistryRow, "send_date", mtbSendDate.Text)
                     mtbSendDate.BackColor = Color.White
                 Else
@@ -493,7 +493,7 @@ Namespace MailRegistryForms
         ''' </summary>
         ''' <returns></returns>
         Private Function ValidateInput() As Boolean
-            Dim model As New ValidationContext(tolValidation)
+            Dim model As New OBVEVO.Common.Validation.ValidationContext(tolValidation)
 
             model.ValidateRequired(txtRegistryNumber)
             model.ValidateRequired(txtDocumentName)
@@ -575,7 +575,7 @@ Namespace MailRegistryForms
 
                 Else
                     model.MarkError(txtWeightType)
-                    txtWeightType.BackColor = ValidationContext.GetBadValueColor()
+                    txtWeightType.BackColor = OBVEVO.Common.Validation.ValidationContext.GetBadValueColor()
                 End If
             End If
 
@@ -649,7 +649,7 @@ Namespace MailRegistryForms
 
                 DBCommon.SetDbValue(_currentRegistryRow, "registry_number", txtRegistryNumber.Text)
                 DBCommon.SetDbValue(_currentRegistryRow, "registry_name", txtDocumentName.Text)
-                If ValidationContext.DateIsValid(mtbSendDate) Then
+                If OBVEVO.Common.Validation.ValidationContext.DateIsValid(mtbSendDate) Then
                     DBCommon.SetDbValue(_currentRegistryRow, "send_date", mtbSendDate.Text)
                 Else
                     _currentRegistryRow.Setsend_dateNull()

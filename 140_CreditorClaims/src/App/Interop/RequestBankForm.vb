@@ -768,7 +768,7 @@ Public Class RequestBankForm
     End Function
 
     Private Function GetmanagerProcedureInfo() As Object
-        Return OBVEVO.Data.ManagerProcedure.Controllers.ManagerProcedureController.GetManagerProcedureInfo(_manProcId)
+        Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(_manProcId)
     End Function
 
     Public Sub OpenFolder(folderPath As String) _

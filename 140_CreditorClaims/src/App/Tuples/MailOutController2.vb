@@ -535,7 +535,7 @@ Public Class MailOutController2
         Else
             Dim countLoop As Integer = rows.Count
             builder.Append("В исходящих №")
-            For Each mail In rows
+            For Each mail As MailOutDS.MailOutRow In rows
                 countLoop -= 1
 
                 ' Numbers are joined by ", ". The last one is followed by a space instead, e.g.
