@@ -589,7 +589,7 @@ Namespace BackgroundTasks
                     Case Else
                         If Not rowAppointment.Ismanproc_idNull AndAlso rowAppointment.manproc_id <> System.Guid.Empty Then
                             Dim logs = New LogsController()
-                            logs.AddLogsToRow(rowAppointment, BuildDeletedMessage(rowAppointment, WorkspaceState.CurrentUser), "Удалена запись", WorkspaceState.CurrentUser, adapter.Appointments(0).manproc_id)
+                            logs.AddLogsToRow(rowAppointment, BuildDeletedMessage(rowAppointment, WorkspaceState.CurrentUser), "Удалена запись", WorkspaceState.CurrentUser.Id, adapter.Appointments(0).manproc_id)
                             logs.SaveLogsToDB()
                         End If
                 End Select

@@ -179,7 +179,7 @@ Namespace ManagerProcedureForms
             Dim mpStartN As Integer = 1
             Dim daStartN As Integer = 1
             'Процедуры по мероприятию(закрытые и не закрытые)
-            Dim field As String = ManagerProcedureBO.GetManProcID(companyId, curAction.procedure_id, deptorId, Nothing)
+            Dim field As Guid = ManagerProcedureBO.GetManProcID(companyId, curAction.procedure_id, deptorId, Nothing)
             Dim actionStatusDs As ActionStatusDS = ActionStatusBO.GetByID(field, curAction.action_id, Nothing)
 
             For Each row As ActionStatusDS.ActionStatusRow In actionStatusDs.ActionStatus
@@ -208,7 +208,7 @@ Namespace ManagerProcedureForms
             companyId As Guid, deptorId As Guid)
             Dim daStartN As Integer = 1
             'Документаций в архиве по мероприятию
-            Dim field As String = ManagerProcedureBO.GetManProcID(companyId, curAction.procedure_id, deptorId, Nothing)
+            Dim field As Guid = ManagerProcedureBO.GetManProcID(companyId, curAction.procedure_id, deptorId, Nothing)
             Dim documents As DocumentArchiveDS = DocumentArchiveBO.GetListByKeys(field, curAction.action_id)
             For Each row As DocumentArchiveDS.DocumentArchiveRow In documents.DocumentArchive
                 docArchiveList.Append(vbCrLf).Append(daStartN).Append(". ") _

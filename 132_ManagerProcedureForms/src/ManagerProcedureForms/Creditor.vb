@@ -485,7 +485,7 @@ Namespace ManagerProcedureForms
         End Sub
         Public Overrides Function LoadData() As System.Data.DataTable
             LoadContextIds()
-            Dim dt As OBVEVO.Data.AssemblyDS = OBVEVO.Data.BO.AssemblyRepresentativeBO.GetForProcedure(ManProcId)
+            Dim dt As OBVEVO.Data.AssemblyRepresentativeDS = OBVEVO.Data.BO.AssemblyRepresentativeBO.GetForProcedure(ManProcId)
             Return dt.AssemblyRepresentative
         End Function
     End Class

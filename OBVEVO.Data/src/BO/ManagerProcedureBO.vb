@@ -176,6 +176,11 @@ Namespace BO
             Adapter(transaction).UpdateColumns(manProcId, "info_about_deposit", DBCommon.DBValue(infoAboutDeposit))
         End Sub
 
+        ''' <summary>The deposit details as the form returns them, stored as their JSON.</summary>
+        Public Shared Sub UpdateInfoAboutDeposit(ByVal manProcId As Guid, ByVal infoAboutDeposit As OBVEVO.Domain.ManagerProcedure.InfoAboutDeposit, Optional ByVal transaction As IDbTransaction = Nothing)
+            UpdateInfoAboutDeposit(manProcId, JsonConvert.SerializeObject(infoAboutDeposit), transaction)
+        End Sub
+
         Public Shared Sub UpdateRegistryReportInfo(ByVal manProcId As Guid, ByVal registryReport As String, Optional ByVal transaction As IDbTransaction = Nothing)
             Adapter(transaction).UpdateColumns(manProcId, "registry_report_data", DBCommon.DBValue(registryReport))
         End Sub

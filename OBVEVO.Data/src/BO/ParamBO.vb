@@ -28,6 +28,11 @@ Namespace BO
             Return result
         End Function
 
+        ''' <summary>A parameter by the id a document row keeps as text (r_name, r_addr).</summary>
+        Public Shared Function GetByParamId(ByVal paramId As String) As ParamsDS
+            Return GetByParamId(New Guid(paramId))
+        End Function
+
         ''' <summary>
         ''' The parameters a generated document uses: those the condition on param_id names (the
         ''' generator's "param_id = '{…}' OR …"), as parameters of the document.
