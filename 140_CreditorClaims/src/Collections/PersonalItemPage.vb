@@ -555,7 +555,7 @@ Public Class PersonalItemPage
             Dim linkForm As Form = New OBVEVO.Common.FormMessageboxWithLink()
             linkForm.ShowDialog()
             If linkForm.DialogResult = DialogResult.Ignore Then
-                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).i3()
+                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).ShowAccountingSummarySection()
             End If
         End If
 

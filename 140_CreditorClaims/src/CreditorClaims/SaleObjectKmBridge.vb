@@ -83,7 +83,7 @@ Public Class SaleObjectKmBridge : Implements ISaleObjectKMBridge
         ' Ignore opens the link and returns False. Any other result returns True.
         If ff.DialogResult = DialogResult.Ignore Then
             Dim controller As MainController = CType(AMABaseController.Instance, MainController)
-            controller.OpenLink()
+            controller.ShowAccountingSummarySection()
             Return False
         End If : Return True
     End Function
