@@ -173,7 +173,7 @@ Public Class CalendarActionHandler
                                                                                              PacketRequestKind.F1CalcSrokPosition)
                     ' The owner is set before ShowDialog so that windows raised through the host
                     ' are parented to this dialog.
-                    guiExternal.SetOwner(formPacketRequest)
+                    guiExternal.SetOwnerWindow(formPacketRequest)
                     formPacketRequest.ShowDialog(cal_group_title.MainForm)
                 End Using
             End If

@@ -131,7 +131,7 @@ Namespace CreditorClaims
                 ' The host bridge was built with the caller's form. It is handed the
                 ' packet-request form only now, because that form does not exist until this Using
                 ' block.
-                bridge.SetOwner(frm)
+                bridge.SetOwnerWindow(frm)
                 frm.ShowDialog(owner)
             End Using
         End Sub

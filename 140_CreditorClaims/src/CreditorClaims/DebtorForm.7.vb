@@ -438,7 +438,7 @@ Namespace CreditorClaims
                 Using unionFrm = New UnionPacketRequestForm(bridge, PathHelper.FormsPath, PacketRequestKind.SpousesPackage)
                     ' The host gets the dialog as its owner before it is shown. Using disposes the
                     ' form after ShowDialog returns.
-                    spousesPacketBridge.SetOwner(unionFrm)
+                    spousesPacketBridge.SetOwnerWindow(unionFrm)
                     unionFrm.ShowDialog(Me)
                 End Using
             End If

@@ -150,7 +150,7 @@ Namespace ManagerProcedureForms
                 Dim exp As GARTARO.PacketRequest.Forms.UnionPacketRequestExternal = GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, rp, Nothing, False)
                 du.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FillingPacketRequestCorrector, Nothing)
                 Using frm As New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(exp, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.KO)
-                    rp.SetOwner(frm)
+                    rp.SetOwnerWindow(frm)
                     frm.ShowDialog(Me)
                 End Using
             Else

@@ -764,6 +764,11 @@ Public Class MailInPropsForm
         Return validation.Validated
     End Function
 
+    ''' <summary>Continue saves through OK first, so it is open when OK is.</summary>
+    Private Sub UpdateContinueButton()
+        btnContinue.Enabled = btnOk.Enabled
+    End Sub
+
     ''' <summary>
     ''' Writes to the row only while the form validates, so edits made while a required field is
     ''' empty or a date is malformed are not copied until the form is valid again.

@@ -354,6 +354,11 @@ Namespace MailRegistryForms
             End If
         End Sub
 
+        ''' <summary>Puts the caret at the start of the empty date box.</summary>
+        Private Sub PiSoftPosition(box As MaskedTextBox)
+            box.Select(0, 0)
+        End Sub
+
 #End Region
 
 #Region "Print"

@@ -293,7 +293,7 @@ Public Class MailOutController2
                                                          AMAState.ProcedureID, AMAState.MainForm)
             Dim toPacketRequest = CType(PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, bridge, Nothing, False), UnionPacketRequestExternal)
             Using requestForm = New UnionPacketRequestForm(toPacketRequest, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, PacketRequestKind.Debtor)
-                bridge.SetOwner(requestForm)
+                bridge.SetOwnerWindow(requestForm)
                 Dim result = requestForm.ShowDialog(AMAState.MainForm)
                 ' The new form skips the refresh only when its result is None. The legacy form
                 ' below refreshes only on OK.
