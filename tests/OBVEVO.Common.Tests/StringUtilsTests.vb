@@ -47,4 +47,16 @@ Public Class StringUtilsTests
         Assert.Equal("112-233-445 95", StringUtils.FormatSnils("11223344595"))
         Assert.Equal("11223344595", StringUtils.ClearSnilsFormat("112-233-445 95"))
     End Sub
+    <Fact>
+    Public Sub RegistryQueuesAreNamedInTheCaseAskedFor()
+        Assert.Equal("Первая очередь", StringUtils.CreditorQueueName2(1, 1, False, OBVEVO.Domain.Declension.Padezh.Nominative))
+        Assert.Equal("третьей очереди (часть 2)", StringUtils.CreditorQueueName2(3, 2, False, OBVEVO.Domain.Declension.Padezh.Genitive))
+        ' A developer's queue 3 is its fourth, its queue 10 the third.
+        Assert.Equal("четвертой очереди (часть 1)", StringUtils.CreditorQueueName2(3, 1, True, OBVEVO.Domain.Declension.Padezh.Genitive))
+        Assert.Equal("Третья очередь (часть 4)", StringUtils.CreditorQueueName2(10, 4, True))
+        Assert.Equal("Вторая очередь за реестром", StringUtils.CreditorQueueName2(42, 1, False, OBVEVO.Domain.Declension.Padezh.Nominative))
+        Assert.Equal("Перед распределением ликвидационной квоты (часть 3)", StringUtils.CreditorQueueName2(50, 3, False, OBVEVO.Domain.Declension.Padezh.Genitive))
+        Assert.Equal("Пятая очередь", StringUtils.ListCreditorQueueCur()(4))
+    End Sub
+
 End Class

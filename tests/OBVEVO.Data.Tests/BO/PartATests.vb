@@ -261,6 +261,26 @@ Public Class PartATests
         Assert.Equal(1, LogsBO.GetLogRowsCount(New GARTARO.Domain.UserActionLogFilter() With {.NameSection = Domain.Logs.SectionType.Contacts.GetDatabaseValue()}))
     End Sub
 
+    <Fact>
+    Public Sub ClaimChangesGatheredForTheRegistryAreWrittenOnceUnderItsSection()
+        Dim procedure = NewProcedure(NewManager("Петров", "Пётр", "Петрович"), "ООО ""Ромашка""", DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        Dim claims As New CreditorRegistryDS()
+        Dim claim = claims.CreditorClaim.NewCreditorClaimRow()
+        claim.claim_id = Guid.NewGuid()
+        claims.CreditorClaim.AddCreditorClaimRow(claim)
+        Dim logs As New LogsDS()
+        Dim controller As New LogsController(logs)
+        controller.AddLogsToRow(claim, "Создана запись Требование первой очереди", "Требование кредитора ООО ""Банк"", размер: 100", Guid.Empty, procedure.manproc_id, True, False)
+        Assert.Equal(1, logs.Logs.Count)
+        controller.SaveLogsToDB()
+        controller.SaveLogsToDB()
+
+        Dim filter As New GARTARO.Domain.UserActionLogFilter() With {.NameSection = Domain.Logs.SectionType.CreditorClaims.GetDatabaseValue()}
+        Dim saved = LogsBO.GetLogsByPage(1, 10, filter).Logs.Single()
+        Assert.Equal("Создана запись Требование первой очереди", saved.act_event)
+        Assert.Equal(claim.claim_id, saved.record_id)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         DB.CloseDatabaseConnection()
         Using server As New NpgsqlConnection(ConnectionString("postgres"))
