@@ -75,7 +75,7 @@ Public Class DeptorAccountForm
             _dataSet.DeptorAccount.AddDeptorAccountRow(_accountRow)
 
             'Проверяем, назначен ли уже основной счет
-            Dim accountDS = DeptorAccountBO.GetByDeptorIdAndAccountType(_deptorId, DebtorAccountType.MAIN)
+            Dim accountDS = DeptorAccountBO.GetByDeptorIdAndAccountType(_deptorId, DBCommon.AccountTypeEnum.Main)
             ' если основной счет уже есть, то новый счет по умолчанию без назначения
             If accountDS.DeptorAccount.Count > 0 Then
                 ' This default is based on a database query for an existing main account, not on
@@ -144,16 +144,16 @@ Public Class DeptorAccountForm
             rbtnNotPurposeAccount.Checked = True
         Else
             Select Case _accountRow.account_type
-                Case DebtorAccountType.MAIN
+                Case DBCommon.AccountTypeEnum.Main
                     rbtnPrimaryAccount.Checked = True
                     Exit Select
-                Case DebtorAccountType.DEPOSIT
+                Case DBCommon.AccountTypeEnum.Earnest
                     rbtnMakingsAccount.Checked = True
                     Exit Select
-                Case DebtorAccountType.MORTGAGE
+                Case DBCommon.AccountTypeEnum.Pledge
                     rbtnMortgageAccount.Checked = True
                     Exit Select
-                ' NONE and any unknown value both show as no purpose.
+                ' Undefined and any unknown value both show as no purpose.
                 Case Else
                     rbtnNotPurposeAccount.Checked = True
             End Select
@@ -258,13 +258,13 @@ Public Class DeptorAccountForm
                                                Where Not rDeptorAccount.Isis_activeNull AndAlso
                                                    rDeptorAccount.is_active = True AndAlso
                                                    Not rDeptorAccount.Isaccount_typeNull AndAlso
-                                                   rDeptorAccount.account_type.Equals(DebtorAccountType.MAIN)).Any Then
+                                                   rDeptorAccount.account_type.Equals(DBCommon.AccountTypeEnum.Main)).Any Then
 
                         Dim rowPrimary As DeptorAccountDS.DeptorAccountRow = _dataSet.DeptorAccount.Where(Function(r As DeptorAccountDS.DeptorAccountRow) _
                                                                                                                                   Not r.Isis_activeNull AndAlso
                                                                                                                                   r.is_active = True AndAlso
                                                                                                                                   Not r.Isaccount_typeNull AndAlso
-                                                                                                                                  r.account_type.Equals(DebtorAccountType.MAIN)).First()
+                                                                                                                                  r.account_type.Equals(DBCommon.AccountTypeEnum.Main)).First()
 
                         ' The bank name is needed only for the confirmation text.
                         Dim primaryContactName As String = ContactBO.GetById(rowPrimary.account_contact_id, Nothing).Contact(0).ContactFullName
@@ -282,7 +282,7 @@ Public Class DeptorAccountForm
                                                               txtAccount.Text, linkBanks.txtText.Text)) Then
                                 ' The other rows are changed and the whole dataset is saved at
                                 ' once, before the Create call below.
-                                ApplyAccountType(DebtorAccountType.MAIN)
+                                ApplyAccountType(DBCommon.AccountTypeEnum.Main)
                                 '==== Здесь же обновляем таблицы депторов
                                 DeptorAccountBO.UpdateAll(_dataSet)
                             Else
@@ -294,7 +294,7 @@ Public Class DeptorAccountForm
                         End If
                     Else
                         'Если основной счет ещё не назначен
-                        _accountRow.account_type = DebtorAccountType.MAIN
+                        _accountRow.account_type = DBCommon.AccountTypeEnum.Main
                         ' is_active is true only for the main account; every other purpose leaves
                         ' it false.
                         _accountRow.is_active = True
@@ -302,11 +302,11 @@ Public Class DeptorAccountForm
                 ElseIf rbtnMakingsAccount.Checked Then
                     If (From rDeptorAccount As DeptorAccountDS.DeptorAccountRow In _dataSet.DeptorAccount.Rows
                                                Where Not rDeptorAccount.Isaccount_typeNull AndAlso
-                                                          rDeptorAccount.account_type.Equals(DebtorAccountType.DEPOSIT)).Any Then
+                                                          rDeptorAccount.account_type.Equals(DBCommon.AccountTypeEnum.Earnest)).Any Then
 
                         Dim rowDeposit As DeptorAccountDS.DeptorAccountRow = _dataSet.DeptorAccount.Where(Function(r As DeptorAccountDS.DeptorAccountRow) _
                                                                                                                                   Not r.Isaccount_typeNull AndAlso
-                                                                                                                                  r.account_type.Equals(DebtorAccountType.DEPOSIT)).First()
+                                                                                                                                  r.account_type.Equals(DBCommon.AccountTypeEnum.Earnest)).First()
 
                         Dim depositContactName As String = ContactBO.GetById(rowDeposit.account_contact_id, Nothing).Contact(0).ContactFullName
 
@@ -319,7 +319,7 @@ Public Class DeptorAccountForm
                                                               " {3} в {4}?",
                                                               rowDeposit.account, depositContactName, Chr(13) & Chr(10),
                                                               txtAccount.Text, linkBanks.txtText.Text)) Then
-                                ApplyAccountType(DebtorAccountType.DEPOSIT)
+                                ApplyAccountType(DBCommon.AccountTypeEnum.Earnest)
                                 '===Здесь же обновляем таблицы депторов
                                 DeptorAccountBO.UpdateAll(_dataSet)
                             Else
@@ -329,17 +329,17 @@ Public Class DeptorAccountForm
                         End If
                     Else
                         'Если счет задатка еще не назначен
-                        _accountRow.account_type = DebtorAccountType.DEPOSIT
+                        _accountRow.account_type = DBCommon.AccountTypeEnum.Earnest
                         _accountRow.is_active = False
                     End If
                 ElseIf rbtnMortgageAccount.Checked Then
                     If (From rDeptorAccount As DeptorAccountDS.DeptorAccountRow In _dataSet.DeptorAccount.Rows
                                                 Where Not rDeptorAccount.Isaccount_typeNull AndAlso
-                                                           rDeptorAccount.account_type.Equals(DebtorAccountType.MORTGAGE)).Any Then
+                                                           rDeptorAccount.account_type.Equals(DBCommon.AccountTypeEnum.Pledge)).Any Then
 
                         Dim rowMortgage As DeptorAccountDS.DeptorAccountRow = _dataSet.DeptorAccount.Where(Function(r As DeptorAccountDS.DeptorAccountRow) _
                                                                                                                                       Not r.Isaccount_typeNull AndAlso
-                                                                                                                                      r.account_type.Equals(DebtorAccountType.MORTGAGE)).First()
+                                                                                                                                      r.account_type.Equals(DBCommon.AccountTypeEnum.Pledge)).First()
 
                         Dim mortgageContactName As String = ContactBO.GetById(rowMortgage.account_contact_id, Nothing).Contact(0).ContactFullName
 
@@ -351,7 +351,7 @@ Public Class DeptorAccountForm
                                                              "Вы уверены, что хотите назначить как залоговый счет {3} в {4}?",
                                                              rowMortgage.account, mortgageContactName, Chr(13) & Chr(10),
                                                              txtAccount.Text, linkBanks.txtText.Text)) Then
-                                ApplyAccountType(DebtorAccountType.MORTGAGE)
+                                ApplyAccountType(DBCommon.AccountTypeEnum.Pledge)
                                 '===Здесь же обновляем таблицы депторов
                                 DeptorAccountBO.UpdateAll(_dataSet)
                             Else
@@ -361,11 +361,11 @@ Public Class DeptorAccountForm
                         End If
                     Else
                         'Если залоговый счет еще не назначен
-                        _accountRow.account_type = DebtorAccountType.MORTGAGE
+                        _accountRow.account_type = DBCommon.AccountTypeEnum.Pledge
                         _accountRow.is_active = False
                     End If
                 Else
-                    _accountRow.account_type = DebtorAccountType.NONE
+                    _accountRow.account_type = DBCommon.AccountTypeEnum.Undefined
                     _accountRow.is_active = False
                 End If
 
@@ -378,13 +378,13 @@ Public Class DeptorAccountForm
 
                 ' Analytics is sent only for deposit and mortgage accounts, not for main or
                 ' no-purpose ones.
-                If Not (_accountRow.account_type = DebtorAccountType.MAIN) And _accountRow.account_type <> DebtorAccountType.NONE Then
+                If Not (_accountRow.account_type = DBCommon.AccountTypeEnum.Main) And _accountRow.account_type <> DBCommon.AccountTypeEnum.Undefined Then
                     Dim analytics = New GA()
                     Dim _action As String = "Регистрация банковского счета"
                     Dim _label As String = String.Empty
-                    If _accountRow.account_type = DebtorAccountType.DEPOSIT Then
+                    If _accountRow.account_type = DBCommon.AccountTypeEnum.Earnest Then
                         _label = "Счет для задатков"
-                    ElseIf _accountRow.account_type = DebtorAccountType.MORTGAGE Then
+                    ElseIf _accountRow.account_type = DBCommon.AccountTypeEnum.Pledge Then
                         _label = "Залоговый счет"
                     End If
                     analytics.SendAction(_action, "Click", _label)
@@ -402,9 +402,9 @@ Public Class DeptorAccountForm
     End Sub
 
     ''' <summary>
-    ''' Makes this row the only live holder of the given purpose. For example, if A is MAIN and
-    ''' active and B gets MAIN, A becomes NONE and inactive, and B becomes MAIN and active. A
-    ''' previous deposit or mortgage row loses its type but keeps its is_active flag.
+    ''' Makes this row the only live holder of the given purpose. For example, if A is Main and
+    ''' active and B gets Main, A becomes Undefined and inactive, and B becomes Main and active. A
+    ''' previous earnest or pledge row loses its type but keeps its is_active flag.
     ''' </summary>
     Public Sub ApplyAccountType(ByVal account_type As Integer)
         For Each acc As DeptorAccountDS.DeptorAccountRow In _dataSet.DeptorAccount
@@ -412,20 +412,20 @@ Public Class DeptorAccountForm
             ' set after the loop.
             If acc.RowState <> DataRowState.Deleted AndAlso acc IsNot _accountRow Then
 
-                If Not acc.Isaccount_typeNull AndAlso acc.account_type = DebtorAccountType.MAIN AndAlso account_type = DebtorAccountType.MAIN Then
+                If Not acc.Isaccount_typeNull AndAlso acc.account_type = DBCommon.AccountTypeEnum.Main AndAlso account_type = DBCommon.AccountTypeEnum.Main Then
 
-                    acc.account_type = DebtorAccountType.NONE
+                    acc.account_type = DBCommon.AccountTypeEnum.Undefined
                     acc.is_active = False
 
-                ElseIf Not acc.Isaccount_typeNull AndAlso acc.account_type = DebtorAccountType.DEPOSIT AndAlso account_type = DebtorAccountType.DEPOSIT OrElse
-                    (Not acc.Isaccount_typeNull AndAlso acc.account_type = DebtorAccountType.MORTGAGE AndAlso account_type = DebtorAccountType.MORTGAGE) Then
+                ElseIf Not acc.Isaccount_typeNull AndAlso acc.account_type = DBCommon.AccountTypeEnum.Earnest AndAlso account_type = DBCommon.AccountTypeEnum.Earnest OrElse
+                    (Not acc.Isaccount_typeNull AndAlso acc.account_type = DBCommon.AccountTypeEnum.Pledge AndAlso account_type = DBCommon.AccountTypeEnum.Pledge) Then
 
-                    acc.account_type = DebtorAccountType.NONE
+                    acc.account_type = DBCommon.AccountTypeEnum.Undefined
                 End If
             End If
         Next
 
-        If account_type = DebtorAccountType.MAIN Then
+        If account_type = DBCommon.AccountTypeEnum.Main Then
             _accountRow.is_active = True
         Else
             _accountRow.is_active = False
