@@ -580,7 +580,7 @@ Partial Public Class WorkersPacketRequestForm
                     count += 1
                 Next
 
-                PrintEnvelope.ShowPrintPreview(Me, envelopes)
+                GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.ShowPrintPreview(Me, envelopes)
             End If
 
             Me.Cursor = Cursors.Default

@@ -1085,7 +1085,7 @@ Partial Public Class PacketRequestForm
                     EnvelopeBuilder.ShowAddressWarning(Nothing)
                 End If
 
-                PrintEnvelope.ShowPrintPreview(Me, lDatas)
+                GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.ShowPrintPreview(Me, lDatas)
             End If
             Me.Cursor = Cursors.Default
 

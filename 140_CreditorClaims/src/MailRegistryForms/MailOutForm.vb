@@ -1146,8 +1146,8 @@ Public Class MailOutForm
                 If DirectCast(GARTARO.Settings.CommonSettings.AMASettings, GARTARO.Settings.Interfaces.IAMAPSettings).IsShowEVRONO _
                             AndAlso CInt(comboTypeRequest.SelectedValue) = 3 Then
                     Try
-                        If evrono.FileCheck(item.FullFilePath) Then
-                            filesAsBytes = evrono.FilePreview(item.FullFilePath)
+                        If evrono.[Module].FileCheck(item.FullFilePath) Then
+                            filesAsBytes = evrono.[Module].FilePreview(item.FullFilePath)
                             If filesAsBytes IsNot Nothing Then
                                 Using ms As New MemoryStream(filesAsBytes)
                                     previewImage = CType(System.Drawing.Image.FromStream(ms), Bitmap)
@@ -1675,7 +1675,7 @@ Public Class MailOutForm
 
         If CInt(comboTypeRequest.SelectedValue) = 3 Then
             Try
-                If evrono.FileCheck(item.FullFilePath) Then
+                If evrono.[Module].FileCheck(item.FullFilePath) Then
                     Using importForm As Form = evrono.binded.ImportPackage(item.FullFilePath, False, DB.g_Connection.ConnectionString, Me, _manprocId)
                         importForm.Owner = Me
                         importForm.StartPosition = FormStartPosition.CenterScreen

@@ -414,7 +414,7 @@ Namespace MailRegistryForms
 
             ' Without the integration setting the list is empty.
             If Settings.Instance.AIntegrationPEP Then
-                defaultList = PrintEnvelope.GetRegisterTemplateNames()
+                defaultList = GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.GetRegisterTemplateNames()
             End If
 
             Return defaultList

@@ -41,8 +41,8 @@ Public Class MailOutController2
         MailOutControllerInstance = Me
         ' The "Ещё" drop-down groups the less frequent actions: forms, inventory printing and
         ' comments.
-        _actionOther = New ActionToolbar("OtherMenu", "Ещё", String.Empty, ActionTypes.TbDropDown, MailActions.MailForms,
-                                         MailActions.PrintInventoryAction, MailActions.AddCommentAction) With {.IsVisibleText = True}
+        _actionOther = New ActionToolbar("OtherMenu", "Ещё", String.Empty, ActionTypes.Menu, {MailActions.MailForms,
+                                         MailActions.PrintInventoryAction, MailActions.AddCommentAction}) With {.IsVisibleText = True}
         ' Without a current manager, or a manager with no default address, no envelope option is
         ' shown in bold.
         If WorkspaceState.CurrentManagerId = Guid.Empty Then Return
@@ -414,7 +414,7 @@ Public Class MailOutController2
         ' Checked after the loop, so the address warning appears at most once for the whole batch.
         If isCorrectSize Then EnvelopeBuilder.ShowAddressWarning(Nothing)
 
-        PrintEnvelope.ShowPrintPreview(AMAState.MainForm, _data)
+        GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.ShowPrintPreview(AMAState.MainForm, _data)
     End Sub
 
     Protected Overrides Sub DoPrintInventory()
