@@ -528,9 +528,9 @@ Namespace BackgroundTasks
 
                         SpouseFIOField =
                             IIf(OBVEVO.Common.Settings.Instance.EnvelopeFrom = OBVEVO.Common.Settings.EnvelopeFromEnum.
-                                             AddMorpher_short_debtor_name OrElse
+                                             ManagerDeptor2 OrElse
                                          OBVEVO.Common.Settings.Instance.EnvelopeFrom = OBVEVO.Common.Settings.EnvelopeFromEnum.
-                                             AddMorpher_short_debtor_name_new, CurrentState.DebtorShortName, CurrentState.DebtorName).
+                                             ManagerDeptor2Short, CurrentState.DebtorShortName, CurrentState.DebtorName).
                                 ToString()
 
                         Dim deptor = DeptorBO.GetById(Me.debtorId).Deptor(0)
