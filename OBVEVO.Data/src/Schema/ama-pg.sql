@@ -1942,3 +1942,8 @@ CREATE VIEW Creditor AS
     SELECT contact_id, concat_ws(' ', lastname, firstname, middlename)::varchar(255) AS name, shortname, inn, ogrn FROM Contact;
 -- The financial analysis conclusions of a procedure, one JSON text (032's FA Storage).
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS finanaliz_results text;
+
+-- appg2
+-- A mail register's kind of shipment is the number of its category (simple, ordered, first-class
+-- letter, simple or ordered parcel), as the register forms write and read it.
+ALTER TABLE MailRegistry ALTER COLUMN mail_type TYPE smallint USING NULLIF(mail_type, '')::smallint;

@@ -379,7 +379,7 @@ Partial Public Class MailRegistryDS
         Public Overloads Function AddMailRegistryRow( _
                     ByVal _mail_no As String,  _
                     ByVal mail_count As Integer,  _
-                    ByVal mail_type As String,  _
+                    ByVal mail_type As Short,  _
                     ByVal manproc_id As System.Guid,  _
                     ByVal no_return As Integer,  _
                     ByVal notes As String,  _
@@ -439,7 +439,7 @@ Partial Public Class MailRegistryDS
             Me.Columns.Add(Me.column_mail_no)
             Me.columnmail_count = New System.Data.DataColumn("mail_count", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnmail_count)
-            Me.columnmail_type = New System.Data.DataColumn("mail_type", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnmail_type = New System.Data.DataColumn("mail_type", GetType(Short), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnmail_type)
             Me.columnmanproc_id = New System.Data.DataColumn("manproc_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.columnauthor = New System.Data.DataColumn("author", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
@@ -559,10 +559,10 @@ Partial Public Class MailRegistryDS
             End Set
         End Property
         
-        Public Property mail_type() As String
+        Public Property mail_type() As Short
             Get
                 Try 
-                    Return CType(Me(Me.tableMailRegistry.mail_typeColumn),String)
+                    Return CType(Me(Me.tableMailRegistry.mail_typeColumn),Short)
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
