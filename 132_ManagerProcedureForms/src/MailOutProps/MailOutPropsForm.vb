@@ -166,7 +166,7 @@ Partial Public Class MailOutPropsForm
             End If
         End If
 
-        linkRecipient.Init(New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.OPF), False)
+        linkRecipient.Init(New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Lookup), False)
 
         mo_MeasureTextProvider = New RequestDescriptionBuilder(mg_ProcID, mg_ParentProcID)
 
@@ -1481,13 +1481,13 @@ Partial Public Class MailOutPropsForm
         ' ahead of Contacts. Other values use LSuiteFilters.CCD, as in the constructor.
         Select Case CInt(comboTypeRequest.SelectedValue)
             Case 1
-                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.OPF)
+                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Lookup)
             Case 2
-                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.OPF)
+                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Lookup)
             Case 3
-                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsBank, LFilters.Contacts}, TypeLookup.OPF)
+                lookupSet = New LookupSettings("Выбор адресата", New LookupFilter() {LFilters.ContactsBank, LFilters.Contacts}, TypeLookup.Lookup)
             Case Else
-                lookupSet = New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.OPF)
+                lookupSet = New LookupSettings("Выбор адресата", LSuiteFilters.CCD, TypeLookup.Lookup)
         End Select
 
         linkRecipient.Init(lookupSet, False)

@@ -72,7 +72,7 @@ Namespace ManagerProcedureForms
             Dim res As String
 
             ' Multi-select, unlike SelectNotificationContact, which picks a single contact.
-            Dim lSetting As New LookupSettings("Выбор контрагента", {LSuiteFilters.ContactsAndChildren}, TypeLookup.ftVoid) With {.IsMultiSelect = True}
+            Dim lSetting As New LookupSettings("Выбор контрагента", {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup) With {.IsMultiSelect = True}
             Dim lForm As New StandartLookup.FormLookup(lSetting)
             Dim dr = lForm.ShowDialog()
 
@@ -337,7 +337,7 @@ Namespace ManagerProcedureForms
 
         Public Function SelectNotificationContact() As String
             Dim res As String
-            Dim lSetting As New LookupSettings("Выбор контрагента", {LSuiteFilters.ContactsAndChildren}, TypeLookup.ftVoid)
+            Dim lSetting As New LookupSettings("Выбор контрагента", {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup)
             Dim lForm As New StandartLookup.FormLookup(lSetting)
             Dim dr = lForm.ShowDialog()
 

@@ -337,7 +337,7 @@ Namespace ManagerProcedureForms
         Public Function SelectInitiators() As String
             Dim lookupSettings As New OBVEVO.UIBase.Lookup.LookupSettings("Выбор кредитора",
                                                                            New OBVEVO.UIBase.Lookup.LookupFilter() {OBVEVO.UIBase.Lookup.LFilters.Creditors},
-                                                                           OBVEVO.UIBase.Lookup.TypeLookup.Standart)
+                                                                           OBVEVO.UIBase.Lookup.TypeLookup.Lookup)
             Dim lookupForm As New OBVEVO.UIBase.Lookup.StandartLookup.FormLookup(lookupSettings)
             ' Cancelling returns an empty string rather than "[]", so the page tells "no selection
             ' made" apart from an empty result.

@@ -198,7 +198,7 @@ Public Class BudgetSettingsView
             ' An AccountCategory of "I" lists income categories; any other value lists expense
             ' categories.
             Dim filter As LookupFilter = IIf(AccountCategory = "I", LFilters.CategoriesIncomes, LFilters.CategoriesExpences)
-            Dim lookupForm As FormLightLookup = New FormLightLookup(New LookupSettings("Выбор вида", New LookupFilter() {filter}, TypeLookup.lt_Business) With {.IsMultiSelect = True})
+            Dim lookupForm As FormLightLookup = New FormLightLookup(New LookupSettings("Выбор вида", New LookupFilter() {filter}, TypeLookup.LightLookup) With {.IsMultiSelect = True})
             If lookupForm.ShowDialog(Me) = DialogResult.OK Then
                 For Each selectedItem As Object In lookupForm.MyState.SelectRows(False)
                     Dim category As AccountDS.AccountCategoryRow

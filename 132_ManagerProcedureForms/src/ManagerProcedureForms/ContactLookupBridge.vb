@@ -22,7 +22,7 @@ Namespace ManagerProcedureForms
         ''' nothing is selected. Callers must treat Guid.Empty as "no choice".
         ''' </summary>
         Public Function OpenContactForm() As Guid Implements IBankStatementBridge.OpenContactForm
-            Dim lookup As New FormLookup(New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Single))
+            Dim lookup As New FormLookup(New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup))
             If DirectCast(lookup, Form).ShowDialog() = DialogResult.OK AndAlso lookup.MyState.SelectItem IsNot Nothing Then
                 Return CType(lookup.MyState.SelectItem("contact_id"), Guid)
             Else

@@ -869,7 +869,7 @@ Partial Public Class CreditorsNotificationForm
                                            LFilters.ContactsTax,
                                            LFilters.ContactsCommissioner,
                                            LFilters.ContactsSelfControl},
-                                           TypeLookup.Standart)
+                                           TypeLookup.Lookup)
 
         Dim formLookup = New StandartLookup.FormLookup(paramLookup)
         If formLookup.ShowDialog() = DialogResult.OK Then

@@ -81,7 +81,7 @@ Namespace ManagerProcedureForms
         ''' The lookup is shown without an owner.
         ''' </summary>
         Public Function OpenLookup() As String Implements IDebtorDebtBridge.OpenLookup
-            Dim lookup As New FormLookup(New LookupSettings("Выбор суда", New LookupFilter() {LFilters.ContactsJudg, LFilters.Contacts}, TypeLookup.Single))
+            Dim lookup As New FormLookup(New LookupSettings("Выбор суда", New LookupFilter() {LFilters.ContactsJudg, LFilters.Contacts}, TypeLookup.Lookup))
             If DirectCast(lookup, Form).ShowDialog() = DialogResult.OK AndAlso lookup.MyState.SelectItem IsNot Nothing Then
                 Return CStr(lookup.MyState.SelectItem("ContactFullName"))
             Else

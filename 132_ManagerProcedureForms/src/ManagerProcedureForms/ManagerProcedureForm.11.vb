@@ -98,7 +98,7 @@ Namespace ManagerProcedureForms
 						Exit Select
 
 					Case "OpenManagerList"
-						Dim settings = New Lookup.LookupSettings("Выбор АУ", New Lookup.LookupFilter() {Lookup.LFilters.Managers}, Lookup.TypeLookup.MultiSelectList)
+						Dim settings = New Lookup.LookupSettings("Выбор АУ", New Lookup.LookupFilter() {Lookup.LFilters.Managers}, Lookup.TypeLookup.Lookup)
 						Dim lookupForm = New Lookup.StandartLookup.FormLookup(settings)
 						If lookupForm.ShowDialog() = DialogResult.OK Then
 							' Only an exact single selection is accepted. Zero or several rows
@@ -119,7 +119,7 @@ Namespace ManagerProcedureForms
 						Exit Select
 
 					Case "OpenNewsPaperLookup"
-						Dim settings = New Lookup.LookupSettings("Выбор газеты", New Lookup.LookupFilter() {Lookup.LFilters.ContactsPress}, Lookup.TypeLookup.SimpleList)
+						Dim settings = New Lookup.LookupSettings("Выбор газеты", New Lookup.LookupFilter() {Lookup.LFilters.ContactsPress}, Lookup.TypeLookup.Lookup)
 						Dim lookupForm = New Lookup.StandartLookup.FormLookup(settings)
 						If lookupForm.ShowDialog() = DialogResult.OK Then
 							Dim rows As IEnumerable(Of ContactDS.ContactRow) = lookupForm.MyState.SelectRows(True).Cast(Of ContactDS.ContactRow)()
@@ -160,7 +160,7 @@ Namespace ManagerProcedureForms
 						Exit Select
 
 					Case "OpenCreditorRegistryHolderLookup"
-						Dim settings = New Lookup.LookupSettings("Выбор реестродержателя", New Lookup.LookupFilter() {Lookup.LFilters.Contacts}, Lookup.TypeLookup.SimpleList)
+						Dim settings = New Lookup.LookupSettings("Выбор реестродержателя", New Lookup.LookupFilter() {Lookup.LFilters.Contacts}, Lookup.TypeLookup.Lookup)
 						Dim lookupForm = New Lookup.StandartLookup.FormLookup(settings)
 						Try
 							If lookupForm.ShowDialog() = DialogResult.OK Then

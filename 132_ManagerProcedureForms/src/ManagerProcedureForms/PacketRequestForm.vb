@@ -932,13 +932,13 @@ Partial Public Class PacketRequestForm
             ' and their children.
             Select Case sonDoc
                 Case "ifns"
-                    lookupSettings = New LookupSettings("Выбор ИФНС", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.ОдиничныйВыбор)
+                    lookupSettings = New LookupSettings("Выбор ИФНС", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Lookup)
                 Case "court"
-                    lookupSettings = New LookupSettings("Выбор суда", New LookupFilter() {LFilters.ContactsJudg, LFilters.Contacts}, TypeLookup.ОдиничныйВыбор)
+                    lookupSettings = New LookupSettings("Выбор суда", New LookupFilter() {LFilters.ContactsJudg, LFilters.Contacts}, TypeLookup.Lookup)
                 Case "gibdd"
-                    lookupSettings = New LookupSettings("Выбор ГИБДД", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.ОдиничныйВыбор)
+                    lookupSettings = New LookupSettings("Выбор ГИБДД", New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Lookup)
                 Case Else
-                    lookupSettings = New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.ОдиничныйВыбор)
+                    lookupSettings = New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup)
             End Select
             Dim lookupForm As New FormLookup(lookupSettings)
             If lookupForm.ShowDialog() = DialogResult.OK Then

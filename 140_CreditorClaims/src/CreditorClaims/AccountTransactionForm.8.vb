@@ -343,7 +343,7 @@ Partial Public Class AccountTransactionForm
 
     Private Sub SelectPayer(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles linkPayer.LinkClicked
 
-        Dim lf As New FormLookup(New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Contact))
+        Dim lf As New FormLookup(New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup))
         If Not lf.ShowDialog = Windows.Forms.DialogResult.OK OrElse lf.MyState.SelectItem Is Nothing Then
             Exit Sub
         End If

@@ -50,8 +50,8 @@ Public Class AppealEditForm
             mtbAppealDate.Text = reviewDate.ToString("dd.MM.yyyy")
         End If
 
-        ucAppealContact.Init(New LookupSettings("Выбор заявителя", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Contact), False)
-        ucAppealLook.Init(New LookupSettings("Выбор органа, рассмотревшего жалобу", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Contact), False)
+        ucAppealContact.Init(New LookupSettings("Выбор заявителя", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup), False)
+        ucAppealLook.Init(New LookupSettings("Выбор органа, рассмотревшего жалобу", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup), False)
     End Sub
 
 #End Region

@@ -38,8 +38,8 @@ Public Class ArbitrationAppealForm
             mtbAppealDate.Text = receivedDate.ToString("dd.MM.yyyy")
         End If
 
-        ucAppealContact.Init(New LookupSettings("Выбор заявителя", {LSuiteFilters.ContactsAndChildren}, TypeLookup.Contact), False)
-        ucAppealLook.Init(New LookupSettings("Выбор органа, рассмотревшего жалобу", {LSuiteFilters.ContactsAndChildren}, TypeLookup.Contact), False)
+        ucAppealContact.Init(New LookupSettings("Выбор заявителя", {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup), False)
+        ucAppealLook.Init(New LookupSettings("Выбор органа, рассмотревшего жалобу", {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup), False)
     End Sub
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click

@@ -213,7 +213,7 @@ Partial Public Class AssemblyController
     Public Function SelectCreditors() As String
         Dim result As String
 
-        Dim headSettings As New LookupSettings("Выбор кредитора", {LFilters.Creditors}, TypeLookup.Standart)
+        Dim headSettings As New LookupSettings("Выбор кредитора", {LFilters.Creditors}, TypeLookup.Lookup)
         Dim lookupForm As New StandartLookup.FormLookup(headSettings)
         Dim dr As DialogResult = lookupForm.ShowDialog()
         If dr = DialogResult.OK Then

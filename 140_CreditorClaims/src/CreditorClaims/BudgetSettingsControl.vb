@@ -184,7 +184,7 @@ Public Class BudgetSettingsControl
             ' "I" selects income categories. Any other value, including Nothing, selects expense
             ' categories.
             Dim filter As UIBase.Lookup.LookupFilter = CType(IIf(Me.AccountCategory = "I", UIBase.Lookup.LFilters.CategoriesIncomes, UIBase.Lookup.LFilters.CategoriesExpences), UIBase.Lookup.LookupFilter)
-            Dim Lookup As OBVEVO.UIBase.Lookup.LightLookup.FormLightLookup = New OBVEVO.UIBase.Lookup.LightLookup.FormLightLookup(New UIBase.Lookup.LookupSettings("Выбор вида", New UIBase.Lookup.LookupFilter() {filter}, UIBase.Lookup.TypeLookup.List) With {.IsMultiSelect = True})
+            Dim Lookup As OBVEVO.UIBase.Lookup.LightLookup.FormLightLookup = New OBVEVO.UIBase.Lookup.LightLookup.FormLightLookup(New UIBase.Lookup.LookupSettings("Выбор вида", New UIBase.Lookup.LookupFilter() {filter}, UIBase.Lookup.TypeLookup.LightLookup) With {.IsMultiSelect = True})
 
             If Lookup.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                 For Each id As Object In Lookup.MyState.SelectRows(False)

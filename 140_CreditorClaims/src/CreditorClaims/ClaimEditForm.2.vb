@@ -288,7 +288,7 @@ Partial Public Class ClaimEditForm
 
         pvCreditor.Visible = False
 
-        linkCreditor.Init(New Lookup.LookupSettings("Выбор кредитора", Lookup.LSuiteFilters.CC, Lookup.TypeLookup.Contacts), True)
+        linkCreditor.Init(New Lookup.LookupSettings("Выбор кредитора", Lookup.LSuiteFilters.CC, Lookup.TypeLookup.Lookup), True)
         If IsNew AndAlso Not _isCopyMode Then
 
             ' Shown only for new, non-copy claims on Windows 7; everywhere else it stays hidden

@@ -197,7 +197,7 @@ Namespace CreditorClaims
 					Alert.ShowErrorBox(ex)
 					Return
 				End Try
-				lookupSettings = New LookupSettings("Заполнение первичных данных", New LookupFilter() {LFilters.NewContacts}, TypeLookup.MultipleSelect)
+				lookupSettings = New LookupSettings("Заполнение первичных данных", New LookupFilter() {LFilters.NewContacts}, TypeLookup.NewCounterparty)
 				Dim formLookup As New StandartLookup.FormLookup(lookupSettings)
 				If formLookup.ShowDialog(Me.AMAState.MainForm) = DialogResult.OK Then
 					' The refresh re-enters DoCommand, whose own Finally resets the cursor to the
@@ -328,7 +328,7 @@ Namespace CreditorClaims
 				Return
 			End Try
 			' The lookup allows only one procedure, of either enterprise or individual debtors.
-			Dim formLookup As StandartLookup.FormLookup = New StandartLookup.FormLookup(New LookupSettings("Выбор процедуры", New LookupFilter() {LFilters.DebtorsEnterprise, LFilters.DebtorsPhysical}, TypeLookup.[Select]))
+			Dim formLookup As StandartLookup.FormLookup = New StandartLookup.FormLookup(New LookupSettings("Выбор процедуры", New LookupFilter() {LFilters.DebtorsEnterprise, LFilters.DebtorsPhysical}, TypeLookup.Lookup))
 			If formLookup.ShowDialog(Me.AMAState.MainForm) = DialogResult.OK Then
 				Dim deptorRow As DeptorDS.DeptorRow = DirectCast(formLookup.MyState.SelectItem, DeptorDS.DeptorRow)
 				Dim arrayList As New ArrayList()

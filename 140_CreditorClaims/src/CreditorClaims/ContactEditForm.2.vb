@@ -155,7 +155,7 @@ Partial Public Class ContactEditForm
             Me.Top = Me.Top + 50
         End If
         Me.LinkSearchBank.Init(New Lookup.LookupSettings("Выбор банка", _
-            New Lookup.LookupFilter() {Lookup.LFilters.ContactsBank}, Lookup.TypeLookup.TripleI), True)
+            New Lookup.LookupFilter() {Lookup.LFilters.ContactsBank}, Lookup.TypeLookup.Lookup), True)
         Me.BindPassportCategories()
         Me.BindRegionLists()
         Me.LoadContactTypes()

@@ -383,7 +383,7 @@ Partial Public Class CreditorClaimForm
 			Alert.ShowErrorBox(ex)
 			Return
 		End Try
-		Dim frmContact As New OBVEVO.UIBase.Lookup.StandartLookup.FormLookup(New OBVEVO.UIBase.Lookup.LookupSettings("Выбор кредитора", OBVEVO.UIBase.Lookup.LSuiteFilters.CC, OBVEVO.UIBase.Lookup.TypeLookup.Other))
+		Dim frmContact As New OBVEVO.UIBase.Lookup.StandartLookup.FormLookup(New OBVEVO.UIBase.Lookup.LookupSettings("Выбор кредитора", OBVEVO.UIBase.Lookup.LSuiteFilters.CC, OBVEVO.UIBase.Lookup.TypeLookup.Lookup))
 		If frmContact.ShowDialog = DialogResult.OK AndAlso frmContact.MyState.SelectItem IsNot Nothing Then
 			Dim contactId As New Guid(frmContact.MyState.SelectItem(0).ToString())
 			' This rejects the claim's own creditor and any repeat, so each contact appears once

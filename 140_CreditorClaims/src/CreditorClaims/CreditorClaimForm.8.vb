@@ -263,7 +263,7 @@ Namespace CreditorClaims
                                           ClaimId <> Guid.Empty AndAlso
                                           (IsNew OrElse IsSaveRequested OrElse (claimRow.claim_id = claimRow.root_id AndAlso Not claimRow.is_archive))
 
-            linkCreditor.Init(New LookupSettings("Выбор кредитора", LSuiteFilters.CC, TypeLookup.Default), True)
+            linkCreditor.Init(New LookupSettings("Выбор кредитора", LSuiteFilters.CC, TypeLookup.Lookup), True)
             _isSaved = False
             'выбор кредиторов 2 и 3-й очереди
             pvCreditor.Visible = True
@@ -288,7 +288,7 @@ Namespace CreditorClaims
                 cmbCreditorPercent.Visible = False
                 pvCreditor.Visible = False
                 _isSaved = True
-                linkCreditor.Init(New LookupSettings("Выбор кредитора", LSuiteFilters.CC, TypeLookup.Default), True)
+                linkCreditor.Init(New LookupSettings("Выбор кредитора", LSuiteFilters.CC, TypeLookup.Lookup), True)
             End If
 
             If IsNew Then

@@ -648,7 +648,7 @@ Partial Public Class CreditorClaimForm2
             Exit Sub
         End Try
         'Форма 
-        Dim frm As New FormLookup(New LookupSettings("Выбор кредитора", LSuiteFilters.CC, TypeLookup.StateF))
+        Dim frm As New FormLookup(New LookupSettings("Выбор кредитора", LSuiteFilters.CC, TypeLookup.Lookup))
 
         If frm.ShowDialog = DialogResult.OK Then
             If Not frm.MyState.SelectItem Is Nothing Then

@@ -276,7 +276,7 @@ Partial Public Class CreditorClaimForm2
         End If
 
         With _registryData.CreditorClaim
-            Dim settings As New LookupSettings("Выбор кредитора", LSuiteFilters.CC, TypeLookup.Default)
+            Dim settings As New LookupSettings("Выбор кредитора", LSuiteFilters.CC, TypeLookup.Lookup)
 
 
             linkCreditor.Init(settings, True)
@@ -284,7 +284,7 @@ Partial Public Class CreditorClaimForm2
             pvCreditor.Visible = False
             _isReasonChanged = True
 
-            linkCreditor.Init(New LookupSettings("Выбор кредитора", LSuiteFilters.CC, TypeLookup.Default), True)
+            linkCreditor.Init(New LookupSettings("Выбор кредитора", LSuiteFilters.CC, TypeLookup.Lookup), True)
             linkBuilding.Init(LFilters.Building, True, String.Empty, New String() {}, False, -1)
             Dim strIncludeReason As String
             If (IsNew) Then

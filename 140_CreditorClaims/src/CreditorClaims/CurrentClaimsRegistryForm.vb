@@ -26,7 +26,7 @@ Partial Public Class CurrentClaimsRegistryForm
         Me.InitializeComponent()
 
         'Добавьте все инициализирующие действия после вызова InitializeComponent().
-        Me.linkCreditor.Init(New LookupSettings("Выбор кредитора", New LookupFilter() {LFilters.Creditors}, TypeLookup.Legal), True)
+        Me.linkCreditor.Init(New LookupSettings("Выбор кредитора", New LookupFilter() {LFilters.Creditors}, TypeLookup.Lookup), True)
 
         OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(Me.Text)
     End Sub

@@ -92,7 +92,7 @@ Public Class DebtorAccountForm
         ' Тип ссылки на ссылочный объект
         For i As Integer = 0 To linkBankArr.Length - 1
             ' Every picker is limited to bank contacts.
-            linkBankArr(i).Init(New LookupSettings("Выбор банка", New LookupFilter() {LFilters.ContactsBank}, TypeLookup.ByKey), True)
+            linkBankArr(i).Init(New LookupSettings("Выбор банка", New LookupFilter() {LFilters.ContactsBank}, TypeLookup.Lookup), True)
         Next
 
         ' Sets the checkbox and delete-button state once before any user input.

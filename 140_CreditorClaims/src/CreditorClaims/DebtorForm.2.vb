@@ -60,7 +60,7 @@ Partial Public Class DebtorForm
 
         ' The lookup offers only tax-office contacts (ContactsTax filter) and only allows
         ' selecting an existing entry.
-        linkIFNS.Init(New LookupSettings("Выбор ИФНС", {LFilters.ContactsTax}, TypeLookup.SelectOnly), True)
+        linkIFNS.Init(New LookupSettings("Выбор ИФНС", {LFilters.ContactsTax}, TypeLookup.Lookup), True)
         ' Each open-bank preview request from the accounts tab runs ReloadView on this form.
         AddHandler UcDebtorAccountsTab1.PreviewOpenBankRequest, AddressOf ReloadView
         ' Must stay after InitializeComponent, because Text is the caption that the designer code

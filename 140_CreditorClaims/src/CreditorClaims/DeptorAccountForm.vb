@@ -97,7 +97,7 @@ Public Class DeptorAccountForm
         If (Me._showLog) Then
             ' With showLog the picker filters out existing banks. Otherwise the bank is filled
             ' from _contactId, if it is among the debtor's account contacts, and then locked.
-            linkBanks.Init(New LookupSettings("Выбор банка", {LFilters.ContactsBankWithoutExisting}, TypeLookup.NONE), True)
+            linkBanks.Init(New LookupSettings("Выбор банка", {LFilters.ContactsBankWithoutExisting}, TypeLookup.Lookup), True)
         Else
             Dim cont = ContactBO.GetContactByAccountContactID(_deptorId) _
                                              .Contact.Rows.Cast(Of ContactDS.ContactRow)() _
@@ -111,7 +111,7 @@ Public Class DeptorAccountForm
             End If
 
             lnkEditBank.Enabled = True
-            linkBanks.Init(New LookupSettings("Выбор банка", {LFilters.ContactsBank}, TypeLookup.NONE), True)
+            linkBanks.Init(New LookupSettings("Выбор банка", {LFilters.ContactsBank}, TypeLookup.Lookup), True)
         End If
 
         ' The OK button starts disabled until the loaded or default values pass validation.

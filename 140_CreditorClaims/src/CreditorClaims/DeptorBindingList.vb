@@ -139,7 +139,7 @@ Public Class DebtorBindingList
         Dim popup As New FormLookup(New LookupSettings( _
             "Выбор процедуры", _
             New LookupFilter() {LFilters.DebtorsEnterprise, LFilters.DebtorsPhysical}, _
-            TypeLookup.standart))
+            TypeLookup.Lookup))
 
 
         If popup.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then

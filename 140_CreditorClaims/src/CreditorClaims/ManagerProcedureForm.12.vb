@@ -102,7 +102,7 @@ Partial Class ManagerProcedureForm
                         }
                     ProcedureKey = JsonConvert.SerializeObject(manager)
                 Case "OpenManagerList"
-                    Dim objProp = New Lookup.LookupSettings("Выбор АУ", New Lookup.LookupFilter() {Lookup.LFilters.Managers}, Lookup.TypeLookup.Bussines)
+                    Dim objProp = New Lookup.LookupSettings("Выбор АУ", New Lookup.LookupFilter() {Lookup.LFilters.Managers}, Lookup.TypeLookup.Lookup)
                     Dim findLawyerForm = New Lookup.StandartLookup.FormLookup(objProp)
                     If findLawyerForm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                         ' A result is built only when exactly one row is selected. OK with any
@@ -123,7 +123,7 @@ Partial Class ManagerProcedureForm
                         ProcedureKey = JsonConvert.SerializeObject(manager)
                     End If
                 Case "OpenNewsPaperLookup"
-                    Dim lookupSettings As New Lookup.LookupSettings("Выбор газеты", New Lookup.LookupFilter() {Lookup.LFilters.ContactsPress}, Lookup.TypeLookup.Standart)
+                    Dim lookupSettings As New Lookup.LookupSettings("Выбор газеты", New Lookup.LookupFilter() {Lookup.LFilters.ContactsPress}, Lookup.TypeLookup.Lookup)
                     Dim newspaperLookup = New Lookup.StandartLookup.FormLookup(lookupSettings)
                     If newspaperLookup.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                         Dim personRows = newspaperLookup.MyState.SelectRows(True).Cast(Of ContactDS.ContactRow)()
@@ -164,7 +164,7 @@ Partial Class ManagerProcedureForm
                         End If
                     End If
                 Case "OpenCreditorRegistryHolderLookup"
-                    Dim lookupSettings As New Lookup.LookupSettings("Выбор реестродержателя", New Lookup.LookupFilter() {Lookup.LFilters.Contacts}, Lookup.TypeLookup.Standart)
+                    Dim lookupSettings As New Lookup.LookupSettings("Выбор реестродержателя", New Lookup.LookupFilter() {Lookup.LFilters.Contacts}, Lookup.TypeLookup.Lookup)
                     Dim holderLookup = New Lookup.StandartLookup.FormLookup(lookupSettings)
                     Try
                         If holderLookup.ShowDialog() = System.Windows.Forms.DialogResult.OK Then

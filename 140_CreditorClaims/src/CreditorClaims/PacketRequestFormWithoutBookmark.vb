@@ -841,15 +841,15 @@ Partial Public Class PacketRequestForm
             Select Case lookupType
                 Case "ifns"
                     lookupOptions = New LookupSettings("Выбор ИФНС",
-                                                        New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Standard)
+                                                        New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Lookup)
                 Case "court"
                     lookupOptions = New LookupSettings("Выбор суда",
-                                                        New LookupFilter() {LFilters.ContactsJudg, LFilters.Contacts}, TypeLookup.Standard)
+                                                        New LookupFilter() {LFilters.ContactsJudg, LFilters.Contacts}, TypeLookup.Lookup)
                 Case "gibdd"
                     lookupOptions = New LookupSettings("Выбор ГИБДД",
-                                                        New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Standard)
+                                                        New LookupFilter() {LFilters.ContactsCommissioner, LFilters.Contacts}, TypeLookup.Lookup)
                 Case Else
-                    lookupOptions = New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Standard)
+                    lookupOptions = New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup)
             End Select
 
             Dim formLookup = New StandartLookup.FormLookup(lookupOptions)

@@ -1024,7 +1024,7 @@ Public Class ProcedureTeamPropsForm
             End If
         Catch ex As Exception
         End Try
-        Dim lookupForm As New FormLookup(New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.IntoFormNotifyController))
+        Dim lookupForm As New FormLookup(New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup))
         If lookupForm.ShowDialog() = Windows.Forms.DialogResult.OK Then
             Dim contact As ContactDS.ContactRow = CType(lookupForm.MyState.SelectItem, ContactDS.ContactRow)
             txtLastname.Text = ""

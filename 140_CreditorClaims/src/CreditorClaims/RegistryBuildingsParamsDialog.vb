@@ -101,7 +101,7 @@ Public Class RegistryBuildingsParamsDialog
     Private Sub RegistryBuildingsParamsDialog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Changing the text raises TextChanged, which runs the first ValidateForm.
         txtDate.Text = Util.GetDate(Date.Now, Util.DateFormat.Long)
-        linkCreditors.Init(New LookupSettings("Выбор кредитора", New LookupFilter() {New RepresentativeCreditorsGrid(False, 0, ContactType.Person)}, TypeLookup.Contact), True)
+        linkCreditors.Init(New LookupSettings("Выбор кредитора", New LookupFilter() {New RepresentativeCreditorsGrid(False, 0, ContactType.Person)}, TypeLookup.Lookup), True)
     End Sub
 
     Private Sub cbIsSingleCreditor_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)

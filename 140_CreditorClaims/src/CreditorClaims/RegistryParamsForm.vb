@@ -435,7 +435,7 @@ Public Class RegistryParamsForm
   End Sub
 
   Private Sub btnOpensCreditorRegistry_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCreditorSelect.Click
-    Dim _dH As New UIBase.Lookup.StandartLookup.FormLookup(New UIBase.Lookup.LookupSettings("Выбор кредитора", New UIBase.Lookup.LookupFilter() {UIBase.Lookup.LFilters.CreditorsInclude}, UIBase.Lookup.TypeLookup.SingleChoice))
+    Dim _dH As New UIBase.Lookup.StandartLookup.FormLookup(New UIBase.Lookup.LookupSettings("Выбор кредитора", New UIBase.Lookup.LookupFilter() {UIBase.Lookup.LFilters.CreditorsInclude}, UIBase.Lookup.TypeLookup.Lookup))
     If _dH.ShowDialog(Me) = DialogResult.OK AndAlso _dH.MyState.IsSelected Then
       Dim creditor As ContactDS.ContactRow = DirectCast(_dH.MyState.SelectItem, ContactDS.ContactRow)
       tbCreditorName.Text = creditor.ContactFullName
