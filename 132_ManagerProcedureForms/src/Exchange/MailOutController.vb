@@ -30,7 +30,7 @@ Public Class MailOutController
 
         Me.otherMenu = _
                    New ActionToolbar("OtherMenu", "Ещё", String.Empty, _
-                   ActionTypes.Popup, _
+                   ActionTypes.Menu, _
                    {MailActions.ReturnAction, _
                     MailActions.PrintInventoryAction, MailActions.AddCommentAction}) With {.IsVisibleText = True}
 

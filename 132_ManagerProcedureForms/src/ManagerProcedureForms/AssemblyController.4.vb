@@ -23,15 +23,15 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Public Class AssemblyActions
 
-            Public Shared CreditorsSection As New OBVEVO.UIBase.Action("AssemblyCreditorSection", "Собрание кредиторов", "claim-list.png", ActionTypes.Activate)
+            Public Shared CreditorsSection As New OBVEVO.UIBase.Action("AssemblyCreditorSection", "Собрание кредиторов", "claim-list.png", ActionTypes.Checked)
 
-            Public Shared CommitteeSection As New OBVEVO.UIBase.Action("AssemblyCommitteeCreditorSection", "Комитет кредиторов", "claim-list.png", ActionTypes.Activate)
+            Public Shared CommitteeSection As New OBVEVO.UIBase.Action("AssemblyCommitteeCreditorSection", "Комитет кредиторов", "claim-list.png", ActionTypes.Checked)
 
-            Public Shared WorkerSection As New OBVEVO.UIBase.Action("AssemblyWorkerSection", "Собрание работников", "claim-list.png", ActionTypes.Activate)
+            Public Shared WorkerSection As New OBVEVO.UIBase.Action("AssemblyWorkerSection", "Собрание работников", "claim-list.png", ActionTypes.Checked)
 
-            Public Shared DevelopersSection As New OBVEVO.UIBase.Action("AssemblyDevelopers", "Собрание дольщиков", "claim-list.png", ActionTypes.Activate)
+            Public Shared DevelopersSection As New OBVEVO.UIBase.Action("AssemblyDevelopers", "Собрание дольщиков", "claim-list.png", ActionTypes.Checked)
 
-            Public Shared ElectronicSection As New OBVEVO.UIBase.Action("«Перейти в раздел электронных собраний кредиторов»", "Электронное собрание", "claim-list.png", ActionTypes.Activate)
+            Public Shared ElectronicSection As New OBVEVO.UIBase.Action("«Перейти в раздел электронных собраний кредиторов»", "Электронное собрание", "claim-list.png", ActionTypes.Checked)
 
         End Class
 

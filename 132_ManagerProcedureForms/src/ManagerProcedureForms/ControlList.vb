@@ -282,7 +282,7 @@ Namespace ManagerProcedureForms
                         ' shortens on every paint. Items(1) is the second command, so a folder
                         ' needs at least two children.
                         MyBase.Items.Add(folder)
-                    ElseIf item.Command.ActionType = ActionTypes.Separator Then
+                    ElseIf item.Command.ActionType = ActionTypes.Empty Then
                         ' Separators are kept out of m_commandItems, so RefreshItems never touches
                         ' them.
                         MyBase.Items.Add(New SeparatorMenuItem())

@@ -172,8 +172,8 @@ Namespace ManagerProcedureForms
         Public Class ItemsCommandActions
             Public Shared NewGroupAction As New OBVEVO.UIBase.Action(CommandNames4.NewGroupCommand, "Новая группа", String.Empty)
             Public Shared NewItemAction As New OBVEVO.UIBase.Action(CommandNames4.NewItemCommand, "Новый объект", String.Empty)
-            Public Shared NewItemsToolbar As New ActionToolbar(CommandNames4.NewItemsMenuCommand, "Создать", "TAddButton.png", ActionTypes.DropDownButton, New OBVEVO.UIBase.Action() {NewGroupAction, NewItemAction}) With {.IsAdd = True, .IsVisibleText = True}
-            Public Shared ExpandMassaAction As New OBVEVO.UIBase.Action(CommandNames4.ExpandMassaGroupsCommand, "Показывать пообъектную расшифровку", "showarchive.gif", ActionTypes.CheckButton)
+            Public Shared NewItemsToolbar As New ActionToolbar(CommandNames4.NewItemsMenuCommand, "Создать", "TAddButton.png", ActionTypes.Menu, New OBVEVO.UIBase.Action() {NewGroupAction, NewItemAction}) With {.IsAdd = True, .IsVisibleText = True}
+            Public Shared ExpandMassaAction As New OBVEVO.UIBase.Action(CommandNames4.ExpandMassaGroupsCommand, "Показывать пообъектную расшифровку", "showarchive.gif", ActionTypes.Checked)
             Public Shared ExportWordAction As New OBVEVO.UIBase.Action("GridReportWord", "Открыть список в Word", "TExportWord.png")
             Public Shared RefreshAction As New OBVEVO.UIBase.Action(CommandNames4.RefreshCommand, "Обновить")
         End Class

@@ -85,7 +85,7 @@ Friend NotInheritable Class MenuDialogHelpers
             If action Is Nothing Then
                 Continue For
             End If
-            If action.ActionType = OBVEVO.UIBase.ActionTypes.SEPARATOR Then
+            If action.ActionType = OBVEVO.UIBase.ActionTypes.Empty Then
                 ' Separators carry no Tag and are not ToolStripMenuItem, so UpdateMenuState skips
                 ' them.
                 menuItem.DropDownItems.Add(New ToolStripSeparator())

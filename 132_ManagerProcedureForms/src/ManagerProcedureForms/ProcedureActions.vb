@@ -20,7 +20,7 @@ Public Class ProcedureActions
             For Each procedureRow In BO.ProcedureBO.GetAllExceptOld.Procedure
                 ' This key prefix must stay equal to FilterKeys.ProcedurePrefix, because
                 ' GetDocumentGroupValues and GetDocumentTitle split the id off after it.
-                actions.Add(New UIBase.Action("Procedure." & procedureRow.procedure_id.ToString(), procedureRow.readablename, String.Empty, UIBase.ActionTypes.SubItem))
+                actions.Add(New UIBase.Action("Procedure." & procedureRow.procedure_id.ToString(), procedureRow.readablename, String.Empty, UIBase.ActionTypes.DefaultAction))
             Next
 
             actions.Add(TemplateMenu.TemplateActions.EmptyAction)
@@ -55,17 +55,17 @@ Public Class ProcedureActions
         ''' Shared fields are built once, when the type is first used, so their titles come from
         ''' GetDocumentTitle at that moment.
         ''' </summary>
-        Public Shared AllFilterAction As New UIBase.Action(FilterKeys.AllFilterName, GetDocumentTitle(FilterKeys.AllFilterName), "", UIBase.ActionTypes.SubItem)
-        Public Shared SystemFilterAction As New UIBase.Action(FilterKeys.SystemFilterName, GetDocumentTitle(FilterKeys.SystemFilterName), "", UIBase.ActionTypes.SubItem)
-        Public Shared UserFilterAction As New UIBase.Action(FilterKeys.UserFilterName, GetDocumentTitle(FilterKeys.UserFilterName), "", UIBase.ActionTypes.SubItem)
-        Public Shared UnlinkedFilterAction As New UIBase.Action(FilterKeys.UnlinkedFilterName, GetDocumentTitle(FilterKeys.UnlinkedFilterName), "", UIBase.ActionTypes.SubItem)
-        Public Shared AssemblyFilterAction As New UIBase.Action(FilterKeys.AssemblyFilterName, GetDocumentTitle(FilterKeys.AssemblyFilterName), "", UIBase.ActionTypes.SubItem)
-        Public Shared AssemblyBuilderFilterAction As New UIBase.Action(FilterKeys.AssemblyBuilderFilterName, GetDocumentTitle(FilterKeys.AssemblyBuilderFilterName), "", UIBase.ActionTypes.SubItem)
+        Public Shared AllFilterAction As New UIBase.Action(FilterKeys.AllFilterName, GetDocumentTitle(FilterKeys.AllFilterName), "", UIBase.ActionTypes.DefaultAction)
+        Public Shared SystemFilterAction As New UIBase.Action(FilterKeys.SystemFilterName, GetDocumentTitle(FilterKeys.SystemFilterName), "", UIBase.ActionTypes.DefaultAction)
+        Public Shared UserFilterAction As New UIBase.Action(FilterKeys.UserFilterName, GetDocumentTitle(FilterKeys.UserFilterName), "", UIBase.ActionTypes.DefaultAction)
+        Public Shared UnlinkedFilterAction As New UIBase.Action(FilterKeys.UnlinkedFilterName, GetDocumentTitle(FilterKeys.UnlinkedFilterName), "", UIBase.ActionTypes.DefaultAction)
+        Public Shared AssemblyFilterAction As New UIBase.Action(FilterKeys.AssemblyFilterName, GetDocumentTitle(FilterKeys.AssemblyFilterName), "", UIBase.ActionTypes.DefaultAction)
+        Public Shared AssemblyBuilderFilterAction As New UIBase.Action(FilterKeys.AssemblyBuilderFilterName, GetDocumentTitle(FilterKeys.AssemblyBuilderFilterName), "", UIBase.ActionTypes.DefaultAction)
         ''' <summary>
         ''' Unlike the shared fields, this is set per FilterActions instance and reads
         ''' ProcedureAction then. Each instance keeps the procedure list from its own construction.
         ''' </summary>
-        Public FiltersAction As New UIBase.Action(FilterKeys.FiltersName, "Фильтры", "filter.gif", UIBase.ActionTypes.Filter, ProcedureAction)
+        Public FiltersAction As New UIBase.Action(FilterKeys.FiltersName, "Фильтры", "filter.gif", UIBase.ActionTypes.Menu, ProcedureAction)
 
     End Class
 

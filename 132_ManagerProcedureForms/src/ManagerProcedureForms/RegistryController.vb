@@ -861,8 +861,8 @@ Public Class RegistryController
         End Function
 
         Public Shared CheckRegistryAction As UIBase.Action = New UIBase.Action("CheckRegistry", "Проверить реестр на ошибки", String.Empty)
-        Public Shared ClaimSectionAction As UIBase.Action = New UIBase.Action("RegistryClaimSection", "Список по требованиям", "claim-list.png", UIBase.ActionTypes.ViewHoriz)
-        Public Shared CreditorSectionAction As UIBase.Action = New UIBase.Action("RegistryCreditorSection", "Список по кредиторам", "creditor-list.png", UIBase.ActionTypes.ViewHoriz)
+        Public Shared ClaimSectionAction As UIBase.Action = New UIBase.Action("RegistryClaimSection", "Список по требованиям", "claim-list.png", UIBase.ActionTypes.Checked)
+        Public Shared CreditorSectionAction As UIBase.Action = New UIBase.Action("RegistryCreditorSection", "Список по кредиторам", "creditor-list.png", UIBase.ActionTypes.Checked)
 
 
         Public Shared RegistryReportAction As UIBase.Action = New UIBase.Action("RegistryReportForAU", "Формирование реестра", String.Empty)

@@ -25,7 +25,7 @@ Namespace ManagerProcedureForms
             ''' This one has blank name, caption and image and is the only action given an explicit
             ''' type, None.
             ''' </summary>
-            Public Shared EmptyAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("", "", "", OBVEVO.UIBase.ActionTypes.None)
+            Public Shared EmptyAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("", "", "", OBVEVO.UIBase.ActionTypes.Empty)
             ''' <summary>
             ''' Each action gets a command name from ActionNames, a caption and an image file name.
             ''' </summary>

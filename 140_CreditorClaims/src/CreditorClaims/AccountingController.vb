@@ -1284,7 +1284,7 @@ Public Class AccountingController
             actions.Add(Global.CreditorClaims.ActionCatalog.ActionDefinitions.EmptyAction)
             actions.Add(ActionCatalog.AllAccountsAction)
             For Each account As AccountDS.AccountRow In accounts.Account
-                actions.Add(New Action("Account." & account.account_id.ToString(), account.account_name, String.Empty, ActionTypes.RadioButton))
+                actions.Add(New Action("Account." & account.account_id.ToString(), account.account_name, String.Empty, ActionTypes.Checked))
             Next
             Return CType(actions.ToArray(GetType(Action)), Action())
         End Get
@@ -1349,12 +1349,12 @@ Public Class AccountingController
 
         Public Shared DeleteAction As Action = New ActionToolbar("DeleteAccountTransaction", "Удалить", "TDelete.png") With {.IsVisibleText = True}
 
-        Public Shared IncomeSectionAction As Action = New Action("AccountingIncomeSection", "Доходы", String.Empty, ActionTypes.RadioButton)
-        Public Shared OutcomeSectionAction As Action = New Action("AccountingOutcomeSection", "Расходы", String.Empty, ActionTypes.RadioButton)
-        Public Shared AllSectionAction As Action = New Action("AccountingAllSection", "Движение (старое)", String.Empty, ActionTypes.RadioButton)
-        Public Shared SummarySectionAction As Action = New Action("AccountingSummarySection", "Движение средств", String.Empty, ActionTypes.RadioButton)
+        Public Shared IncomeSectionAction As Action = New Action("AccountingIncomeSection", "Доходы", String.Empty, ActionTypes.Checked)
+        Public Shared OutcomeSectionAction As Action = New Action("AccountingOutcomeSection", "Расходы", String.Empty, ActionTypes.Checked)
+        Public Shared AllSectionAction As Action = New Action("AccountingAllSection", "Движение (старое)", String.Empty, ActionTypes.Checked)
+        Public Shared SummarySectionAction As Action = New Action("AccountingSummarySection", "Движение средств", String.Empty, ActionTypes.Checked)
 
-        Public Shared AllAccountsAction As Action = New Action("AccountAll", "Все учётные группы", String.Empty, ActionTypes.RadioButton)
+        Public Shared AllAccountsAction As Action = New Action("AccountAll", "Все учётные группы", String.Empty, ActionTypes.Checked)
         Public Shared AccountListAction As Action = New Action("AccountList", "Учётные группы", String.Empty)
 
         Public Shared PrintExpenseInventoryAction As Action = New Action("PrintExpenseInventory", "Печать описи", String.Empty)

@@ -19,7 +19,7 @@ Public Class ActionCatalog2
             For Each row As ProcedureDS.ProcedureRow In table.Procedure
                 ' The "Procedure." prefix must match what GetDocumentGroupValues and
                 ' GetActionTitle strip off to get the GUID.
-                actions.Add(New UIBase.Action("Procedure." + row.procedure_id.ToString(), row.readablename, String.Empty, UIBase.ActionTypes.Action))
+                actions.Add(New UIBase.Action("Procedure." + row.procedure_id.ToString(), row.readablename, String.Empty, UIBase.ActionTypes.DefaultAction))
             Next
 
             actions.Add(ActionCatalog.ActionDefinitions.EmptyAction)
@@ -134,19 +134,19 @@ Public Class ActionCatalog2
         ''' <summary>
         ''' Titles are read once, when this type is first used.
         ''' </summary>
-        Public Shared AllFilterAction As UIBase.Action = New UIBase.Action(FilterNames.AllFilterKey, GetActionTitle(FilterNames.AllFilterKey), "", UIBase.ActionTypes.Action)
-        Public Shared SystemDocumentFilterAction As UIBase.Action = New UIBase.Action(FilterNames.SystemDocumentFilterKey, GetActionTitle(FilterNames.SystemDocumentFilterKey), "", UIBase.ActionTypes.Action)
-        Public Shared UserDocumentFilterAction As UIBase.Action = New UIBase.Action(FilterNames.UserDocumentFilterKey, GetActionTitle(FilterNames.UserDocumentFilterKey), "", UIBase.ActionTypes.Action)
-        Public Shared UnlinkedDocumentFilterAction As UIBase.Action = New UIBase.Action(FilterNames.UnlinkedDocumentFilterKey, GetActionTitle(FilterNames.UnlinkedDocumentFilterKey), "", UIBase.ActionTypes.Action)
-        Public Shared AssemblyFilterAction As UIBase.Action = New UIBase.Action(FilterNames.AssemblyFilterKey, GetActionTitle(FilterNames.AssemblyFilterKey), "", UIBase.ActionTypes.Action)
-        Public Shared AssemblyBuilderFilterAction As UIBase.Action = New UIBase.Action(FilterNames.AssemblyBuilderFilterKey, GetActionTitle(FilterNames.AssemblyBuilderFilterKey), "", UIBase.ActionTypes.Action)
+        Public Shared AllFilterAction As UIBase.Action = New UIBase.Action(FilterNames.AllFilterKey, GetActionTitle(FilterNames.AllFilterKey), "", UIBase.ActionTypes.DefaultAction)
+        Public Shared SystemDocumentFilterAction As UIBase.Action = New UIBase.Action(FilterNames.SystemDocumentFilterKey, GetActionTitle(FilterNames.SystemDocumentFilterKey), "", UIBase.ActionTypes.DefaultAction)
+        Public Shared UserDocumentFilterAction As UIBase.Action = New UIBase.Action(FilterNames.UserDocumentFilterKey, GetActionTitle(FilterNames.UserDocumentFilterKey), "", UIBase.ActionTypes.DefaultAction)
+        Public Shared UnlinkedDocumentFilterAction As UIBase.Action = New UIBase.Action(FilterNames.UnlinkedDocumentFilterKey, GetActionTitle(FilterNames.UnlinkedDocumentFilterKey), "", UIBase.ActionTypes.DefaultAction)
+        Public Shared AssemblyFilterAction As UIBase.Action = New UIBase.Action(FilterNames.AssemblyFilterKey, GetActionTitle(FilterNames.AssemblyFilterKey), "", UIBase.ActionTypes.DefaultAction)
+        Public Shared AssemblyBuilderFilterAction As UIBase.Action = New UIBase.Action(FilterNames.AssemblyBuilderFilterKey, GetActionTitle(FilterNames.AssemblyBuilderFilterKey), "", UIBase.ActionTypes.DefaultAction)
 
         ''' <summary>
         ''' This is an instance field, so every new FilterActionSet runs ProcedureAction again and
         ''' queries the procedures.
         ''' </summary>
         Public FiltersRoot As UIBase.Action = New UIBase.Action(FilterNames.FiltersKey, "Фильтры",
-                                                                "filter.gif", UIBase.ActionTypes.Group,
+                                                                "filter.gif", UIBase.ActionTypes.Menu,
                                                                 ActionCatalog2.ProcedureAction)
     End Class
 

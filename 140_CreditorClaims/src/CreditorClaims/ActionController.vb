@@ -59,8 +59,8 @@ Namespace CreditorClaims
             Public Shared ShowDocumentCommand As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ShowDocument", "Свойства документа", "TOpenInfo.png")
             Public Shared ShowActionCommand As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ShowAction", "Свойства мероприятия", "TOpenInfo.png")
 
-            Public Shared ActionNameSectionCommand As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ActionNameSection", "По мероприятию", "new_action.png", OBVEVO.UIBase.ActionTypes.Section)
-            Public Shared ActionGroupSectionCommand As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ActionGroupSection", "По типу документа", "new_action.png", OBVEVO.UIBase.ActionTypes.Section)
+            Public Shared ActionNameSectionCommand As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ActionNameSection", "По мероприятию", "new_action.png", OBVEVO.UIBase.ActionTypes.Checked)
+            Public Shared ActionGroupSectionCommand As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ActionGroupSection", "По типу документа", "new_action.png", OBVEVO.UIBase.ActionTypes.Checked)
 
         End Class
 

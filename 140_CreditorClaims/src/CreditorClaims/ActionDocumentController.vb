@@ -165,8 +165,8 @@ Namespace CreditorClaims
             ''' </summary>
             Public Shared PrintListAction As Action = New Action("Print", "Печать списков", "TPrint.png", ActionTypes.Menu, New Action() {GridViewBase.ActionDefinitions.PrintAction, PrintPlanAction})
 
-            Public Shared ByActionSection As Action = New Action("ActionNameSection", "По мероприятию", "new_action.png", ActionTypes.Section)
-            Public Shared ByGroupSection As Action = New Action("ActionGroupSection", "По типу документа", "new_action.png", ActionTypes.Section)
+            Public Shared ByActionSection As Action = New Action("ActionNameSection", "По мероприятию", "new_action.png", ActionTypes.Checked)
+            Public Shared ByGroupSection As Action = New Action("ActionGroupSection", "По типу документа", "new_action.png", ActionTypes.Checked)
 
         End Class
 

@@ -21,13 +21,13 @@ Partial Public Class AssemblyController
     Inherits GridViewBase
 
     Public Class SectionActions
-        Public Shared Creditors As New Action("AssemblyCreditorSection", "Собрание кредиторов", "claim-list.png", ActionTypes.Product)
-        Public Shared CommitteeCreditors As New Action("AssemblyCommitteeCreditorSection", "Комитет кредиторов", "claim-list.png", ActionTypes.Product)
-        Public Shared Workers As New Action("AssemblyWorkerSection", "Собрание работников", "claim-list.png", ActionTypes.Product)
+        Public Shared Creditors As New Action("AssemblyCreditorSection", "Собрание кредиторов", "claim-list.png", ActionTypes.Checked)
+        Public Shared CommitteeCreditors As New Action("AssemblyCommitteeCreditorSection", "Комитет кредиторов", "claim-list.png", ActionTypes.Checked)
+        Public Shared Workers As New Action("AssemblyWorkerSection", "Собрание работников", "claim-list.png", ActionTypes.Checked)
 
-        Public Shared Developers As New Action("AssemblyDevelopers", "Собрание дольщиков", "claim-list.png", ActionTypes.Product)
+        Public Shared Developers As New Action("AssemblyDevelopers", "Собрание дольщиков", "claim-list.png", ActionTypes.Checked)
 
-        Public Shared ElectronicMeeting As New Action("«Перейти в раздел электронных собраний кредиторов»", "Электронное собрание", "claim-list.png", ActionTypes.Product)
+        Public Shared ElectronicMeeting As New Action("«Перейти в раздел электронных собраний кредиторов»", "Электронное собрание", "claim-list.png", ActionTypes.Checked)
     End Class
 
     Public Function GetDefaultAddresses(memberGroup As String, extended As Boolean) As String

@@ -165,8 +165,8 @@ Public Class AssetsController
         Public Shared NewGroupAction As New Action(MenuCommands.NewGroupCommand, "Новая группа", String.Empty)
         Public Shared NewItemAction As New Action(MenuCommands.NewItemCommand, "Новый объект", String.Empty)
 
-        Public Shared NewItemsMenuToolbar As New ActionToolbar(MenuCommands.NewItemsMenuCommand, "Создать", "TAddButton.png", ActionTypes.DropDownMenuItem, New Action() {NewGroupAction, NewItemAction}) With {.IsAdd = True, .IsVisibleText = True}
-        Public Shared ExpandMassaAction As New Action(MenuCommands.ExpandMassaGroupsCommand, "Показывать пообъектную расшифровку", "showarchive.gif", ActionTypes.CheckBox)
+        Public Shared NewItemsMenuToolbar As New ActionToolbar(MenuCommands.NewItemsMenuCommand, "Создать", "TAddButton.png", ActionTypes.Menu, New Action() {NewGroupAction, NewItemAction}) With {.IsAdd = True, .IsVisibleText = True}
+        Public Shared ExpandMassaAction As New Action(MenuCommands.ExpandMassaGroupsCommand, "Показывать пообъектную расшифровку", "showarchive.gif", ActionTypes.Checked)
         Public Shared GridReportWordAction As New Action("GridReportWord", "Открыть список в Word", "TExportWord.png")
         Public Shared RefreshAction As New Action(MenuCommands.RefreshCommand, "Обновить")
     End Class

@@ -557,7 +557,7 @@ Namespace CreditorClaims
 			''' The import action is reached only through this submenu. It is not on the toolbar
 			''' directly.
 			''' </summary>
-			Public Shared OtherMenuAction As ActionToolbar = New ActionToolbar("OtherMenu", "Ещё", String.Empty, ActionTypes.SubMenu, New Action() {ContactMenuActions.ImportAction}) With {
+			Public Shared OtherMenuAction As ActionToolbar = New ActionToolbar("OtherMenu", "Ещё", String.Empty, ActionTypes.Menu, New Action() {ContactMenuActions.ImportAction}) With {
 				.IsVisibleText = True
 			}
 

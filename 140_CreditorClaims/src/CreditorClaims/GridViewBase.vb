@@ -199,10 +199,10 @@ Public MustInherit Class GridViewBase : Inherits MainController
                     End If
                     ' The command id is the prefix plus the layout key; CheckedCommand and
                     ' ApplyGridSettings strip the prefix to get the key back.
-                    listOfActions.Add(New OBVEVO.UIBase.Action(CommandNames2.SystemGridSettingsPrefix & currentGridSettingsItem.Key, currentGridSettingsItem.Name, String.Empty, OBVEVO.UIBase.ActionTypes.LeftChecked))
+                    listOfActions.Add(New OBVEVO.UIBase.Action(CommandNames2.SystemGridSettingsPrefix & currentGridSettingsItem.Key, currentGridSettingsItem.Name, String.Empty, OBVEVO.UIBase.ActionTypes.Checked))
                 Next
             ElseIf defaultUserGridSettings IsNot Nothing Then
-                listOfActions.Add(New OBVEVO.UIBase.Action(CommandNames2.SystemGridSettingsPrefix & defaultUserGridSettings.Key, defaultUserGridSettings.Name, String.Empty, OBVEVO.UIBase.ActionTypes.LeftChecked))
+                listOfActions.Add(New OBVEVO.UIBase.Action(CommandNames2.SystemGridSettingsPrefix & defaultUserGridSettings.Key, defaultUserGridSettings.Name, String.Empty, OBVEVO.UIBase.ActionTypes.Checked))
             End If
 
             ' The separator before the editor entry appears only when at least one layout entry
@@ -213,7 +213,7 @@ Public MustInherit Class GridViewBase : Inherits MainController
 
             listOfActions.Add(ActionDefinitions.GridSettingsAction)
 
-            Dim result As New OBVEVO.UIBase.Action(CommandNames2.GridSettingsMenuCommand, "Настройки таблицы", "TEditTable.png", OBVEVO.UIBase.ActionTypes.RightDown, listOfActions.ToArray)
+            Dim result As New OBVEVO.UIBase.Action(CommandNames2.GridSettingsMenuCommand, "Настройки таблицы", "TEditTable.png", OBVEVO.UIBase.ActionTypes.Menu, listOfActions.ToArray)
 
             Return result
         End Get
@@ -592,7 +592,7 @@ Public MustInherit Class GridViewBase : Inherits MainController
         ''' in declaration order, and moved below they would still be Nothing when this array is
         ''' built.
         ''' </summary>
-        Public Shared PrintEnvelopeAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.ActionToolbar(CommandNames2.PrintEnvelopeCommand, "Печать конвертов", "TPrintEnvelope.png", OBVEVO.UIBase.ActionTypes.RightDown, New OBVEVO.UIBase.Action() {PrintEnvelopeLegalAction, PrintEnvelopeHomeAction, PrintEnvelopeReporterAction}) With {.IsVisibleText = True}
+        Public Shared PrintEnvelopeAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.ActionToolbar(CommandNames2.PrintEnvelopeCommand, "Печать конвертов", "TPrintEnvelope.png", OBVEVO.UIBase.ActionTypes.Menu, New OBVEVO.UIBase.Action() {PrintEnvelopeLegalAction, PrintEnvelopeHomeAction, PrintEnvelopeReporterAction}) With {.IsVisibleText = True}
         Public Shared PrintAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(CommandNames2.PrintCommand, "Печать списка", "TPrint.png")
 
         Public Shared GridSettingsAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(CommandNames2.GridSettingsCommand, "Настройки таблицы...", "TEditTable.png")

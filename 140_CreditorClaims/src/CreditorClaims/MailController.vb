@@ -63,12 +63,12 @@ Public Class MailController
         Public Shared GenerateFileAction As Action = New ActionToolbar("GenereateFile", "Сгенерировать пакет писем", "TMailRegistryIcon.png") With {.IsVisibleText = True}
         Public Shared ExportExcelAction As Action = New ActionToolbar("ExportExcel", "Экспорт в MS Excel", String.Empty) With {.IsVisibleText = True}
         Public Shared ClearMarkAction As Action = New Action("ClearMark", "Снять метку", String.Empty)
-        Public Shared MailInSectionAction As Action = New Action("MailInSection", "Входящие", "income.gif", ActionTypes.ShowSection)
-        Public Shared MailOutSectionAction As Action = New Action("MailOutSection", "Исходящие", "outcome.gif", ActionTypes.ShowSection)
-        Public Shared MailRegistrySectionAction As Action = New Action("MailRegistrySection", "Почтовые реестры", "outcome+.gif", ActionTypes.ShowSection)
-        Public Shared MailAgreementSectionAction As Action = New Action("MailAgreementSection", "Договоры", "docs.gif", ActionTypes.ShowSection)
-        Public Shared MailOrderSectionAction As Action = New Action("MailOrderSection", "Приказы", "order.gif", ActionTypes.ShowSection)
-        Public Shared MailOtherSectionAction As Action = New Action("MailOtherSection", "Прочие", "other.gif", ActionTypes.ShowSection)
+        Public Shared MailInSectionAction As Action = New Action("MailInSection", "Входящие", "income.gif", ActionTypes.Checked)
+        Public Shared MailOutSectionAction As Action = New Action("MailOutSection", "Исходящие", "outcome.gif", ActionTypes.Checked)
+        Public Shared MailRegistrySectionAction As Action = New Action("MailRegistrySection", "Почтовые реестры", "outcome+.gif", ActionTypes.Checked)
+        Public Shared MailAgreementSectionAction As Action = New Action("MailAgreementSection", "Договоры", "docs.gif", ActionTypes.Checked)
+        Public Shared MailOrderSectionAction As Action = New Action("MailOrderSection", "Приказы", "order.gif", ActionTypes.Checked)
+        Public Shared MailOtherSectionAction As Action = New Action("MailOtherSection", "Прочие", "other.gif", ActionTypes.Checked)
 
         ''' <summary>
         ''' Shares the id "NewMail" with FirstAction, so it has the same enablement and runs the

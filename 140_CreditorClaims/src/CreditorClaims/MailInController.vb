@@ -93,15 +93,15 @@ Public Class MailInController
             For Each mark As MailMarkModel In MailMarks
                 ' The id carries the mark code, for example code 3 gives "AddMark3", and DoCommand
                 ' parses it back.
-                actions.Add(New OBVEVO.UIBase.Action("AddMark" & CInt(mark.CodeNumber), mark.Name, mark.ColorCode, ActionTypes.ColorMark))
+                actions.Add(New OBVEVO.UIBase.Action("AddMark" & CInt(mark.CodeNumber), mark.Name, mark.ColorCode, ActionTypes.Mark))
             Next
             ' The separator appears only when there is at least one mark. "Редактировать" is
             ' always the last item.
             If actions.Any Then
-                actions.Add(New OBVEVO.UIBase.Action(String.Empty, String.Empty, String.Empty, ActionTypes.Separator))
+                actions.Add(New OBVEVO.UIBase.Action(String.Empty, String.Empty, String.Empty, ActionTypes.Empty))
             End If
             actions.Add(New OBVEVO.UIBase.Action("EditMark", "Редактировать", String.Empty))
-            Return New OBVEVO.UIBase.Action("AddMarkMenu", "Добавить метку", String.Empty, ActionTypes.SubMenu, actions.ToArray)
+            Return New OBVEVO.UIBase.Action("AddMarkMenu", "Добавить метку", String.Empty, ActionTypes.Menu, actions.ToArray)
         End Get
     End Property
 

@@ -226,7 +226,7 @@ Public Class ManagerListController
         ''' A combo with two items, "no grouping" and "SRO". CheckedCommand decides which one is
         ''' shown as checked.
         ''' </summary>
-        Public Shared GroupByAction As New Action(CommandNames.GroupByCommand, "Группировать по", "", ActionTypes.Combo, New Action() {NoGroupsAction, GroupBySroAction})
+        Public Shared GroupByAction As New Action(CommandNames.GroupByCommand, "Группировать по", "", ActionTypes.ComboBox, New Action() {NoGroupsAction, GroupBySroAction})
 
     End Class
 

@@ -165,9 +165,9 @@ Namespace CreditorClaims
             ''' <summary>
             ''' ShowArch and HideArch are check actions whose state comes from CheckedCommand.
             ''' </summary>
-            Public Shared ShowArchive As Action = New Action("ShowArch", "Показывать архивные записи", String.Empty, ActionTypes.Check)
+            Public Shared ShowArchive As Action = New Action("ShowArch", "Показывать архивные записи", String.Empty, ActionTypes.Checked)
             Public Shared ImportFromClipboard As Action = New Action("ImportFromClipboard", "Импорт требований из буфера обмена", String.Empty)
-            Public Shared HideArchive As Action = New Action("HideArch", "Скрывать архивные записи", String.Empty, ActionTypes.Check)
+            Public Shared HideArchive As Action = New Action("HideArch", "Скрывать архивные записи", String.Empty, ActionTypes.Checked)
             Public Shared OpenImportTemplate As Action = New Action("OpenImportTemplate", "Открыть образец файла для импорта", String.Empty)
 
             Public Shared NewBuilding As Action = New ActionToolbar(RegistryCommandNames.NewBuildingCommand, "Добавить объект", "TAddButton.png") With {.IsAdd = True, .IsVisibleText = True}
@@ -193,9 +193,9 @@ Namespace CreditorClaims
             Public Shared DeleteCreditor As Action = New ActionToolbar(RegistryCommandNames.DeleteCreditorCommand, "Удалить", "TDelete.png") With {.IsVisibleText = True}
             Public Shared CreditorCard As Action = New Action(RegistryCommandNames.CreditorCardCommand, "Карта кредитора", String.Empty)
 
-            Public Shared ObjectBuildingsSection As Action = New Action("RegistryObjectBuildingsSection", "Список по объектам строительства", "builders_list.png", ActionTypes.Check)
-            Public Shared ClaimBuildingsSection As Action = New Action("RegistryClaimBuildingsSection", "Список по требованиям", "claim-list.png", ActionTypes.Check)
-            Public Shared CreditorBuildingsSection As Action = New Action("RegistryCreditorBuildingsSection", "Список по кредиторам", "creditor-list.png", ActionTypes.Check)
+            Public Shared ObjectBuildingsSection As Action = New Action("RegistryObjectBuildingsSection", "Список по объектам строительства", "builders_list.png", ActionTypes.Checked)
+            Public Shared ClaimBuildingsSection As Action = New Action("RegistryClaimBuildingsSection", "Список по требованиям", "claim-list.png", ActionTypes.Checked)
+            Public Shared CreditorBuildingsSection As Action = New Action("RegistryCreditorBuildingsSection", "Список по кредиторам", "creditor-list.png", ActionTypes.Checked)
 
             ''' <summary>
             ''' Shared fields initialise in textual order. The actions listed here must be declared

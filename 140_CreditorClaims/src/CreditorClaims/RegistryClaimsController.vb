@@ -186,7 +186,7 @@ Public Class RegistryClaimsController
 	Public Overrides ReadOnly Property ToolbarActions As UIBase.Action()
 		Get
 			Dim massRepaymentClaims = New UIBase.ActionToolbar("MassRepaymentClaims", "Погасить требования",
-															  String.Empty, UIBase.ActionTypes.atPlacemark,
+															  String.Empty, UIBase.ActionTypes.Mark,
 															 {RegistryActions.RepaymentSelected,
 															  RegistryActions.RepaymentByBuilding}) With {
 				.IsAdd = True,

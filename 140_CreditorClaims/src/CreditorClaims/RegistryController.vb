@@ -53,7 +53,7 @@ Namespace CreditorClaims
 			' IsPhysicalProcedure() is passed as the queue flag, so physical-debtor procedures get
 			' four queues instead of five in both drop-downs. It reads the shared controller
 			' instance, so one must have been constructed before this menu is built.
-			Return New OBVEVO.UIBase.ActionToolbar("OtherMenu", "Ещё", String.Empty, OBVEVO.UIBase.ActionTypes.DropDown, New OBVEVO.UIBase.Action() {Actions2.DistributeMoney(IsPhysicalProcedure()), Actions2.MoveToOtherQueueMenu(IsPhysicalProcedure())}) With {.IsVisibleText = True}
+			Return New OBVEVO.UIBase.ActionToolbar("OtherMenu", "Ещё", String.Empty, OBVEVO.UIBase.ActionTypes.Menu, New OBVEVO.UIBase.Action() {Actions2.DistributeMoney(IsPhysicalProcedure()), Actions2.MoveToOtherQueueMenu(IsPhysicalProcedure())}) With {.IsVisibleText = True}
 		End Function
 		Protected ReadOnly Property TypeDeptor() As ObjectKind
 			Get
@@ -399,13 +399,13 @@ Namespace CreditorClaims
 			CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(section, Nothing)
 		End Sub
 		Public Class Actions2
-			Public Shared RegistryClaimSection As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("RegistryClaimCurSection", "Текущие требования", "claim-list.png", OBVEVO.UIBase.ActionTypes.Section)
-			Public Shared RegistryCreditorSection As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("RegistryCreditorCurSection", "Кредиторы по ТТ", "creditor-list.png", OBVEVO.UIBase.ActionTypes.Section)
+			Public Shared RegistryClaimSection As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("RegistryClaimCurSection", "Текущие требования", "claim-list.png", OBVEVO.UIBase.ActionTypes.Checked)
+			Public Shared RegistryCreditorSection As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("RegistryCreditorCurSection", "Кредиторы по ТТ", "creditor-list.png", OBVEVO.UIBase.ActionTypes.Checked)
 
 			Public Shared CreditorProperties As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("CreditorProps", "Свойства", "TOpenInfo.png")
 			Public Shared DeleteCreditor As OBVEVO.UIBase.Action = New OBVEVO.UIBase.ActionToolbar("DelCreditor", "Удалить", "TDelete.png") With {.IsVisibleText = True}
 			Public Shared CreditorCard As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("CreditorCard", "Карта кредитора", String.Empty)
-			Public Shared CreditorMenu As OBVEVO.UIBase.ActionToolbar = New OBVEVO.UIBase.ActionToolbar("OtherMenu", "Ещё", String.Empty, OBVEVO.UIBase.ActionTypes.DropDown, New OBVEVO.UIBase.Action() {CreditorCard}) With {.IsVisibleText = True}
+			Public Shared CreditorMenu As OBVEVO.UIBase.ActionToolbar = New OBVEVO.UIBase.ActionToolbar("OtherMenu", "Ещё", String.Empty, OBVEVO.UIBase.ActionTypes.Menu, New OBVEVO.UIBase.Action() {CreditorCard}) With {.IsVisibleText = True}
 
 			Public Shared PrintRegistry As OBVEVO.UIBase.Action = New OBVEVO.UIBase.ActionToolbar("PrintRegistryCurrent", "Печать реестра", "TPrint.png") With {.IsVisibleText = True}
 			Public Shared MassRepayment As OBVEVO.UIBase.Action = New OBVEVO.UIBase.ActionToolbar("MassRepaymentClaims", "Погасить требования", "new_claim.png") With {.IsAdd = True, .IsVisibleText = True}
@@ -433,7 +433,7 @@ Namespace CreditorClaims
 			''' This drop-down is the only print action the register exposes. It holds the grid
 			''' report and the repayment history export.
 			''' </summary>
-			Public Shared ExportExcelMenu As OBVEVO.UIBase.ActionToolbar = New OBVEVO.UIBase.ActionToolbar("MenuExportExcel", "Экспорт в MS Excel", String.Empty, OBVEVO.UIBase.ActionTypes.DropDown, New OBVEVO.UIBase.Action() {GridReport, ExportHistoryList}) With {.IsVisibleText = True}
+			Public Shared ExportExcelMenu As OBVEVO.UIBase.ActionToolbar = New OBVEVO.UIBase.ActionToolbar("MenuExportExcel", "Экспорт в MS Excel", String.Empty, OBVEVO.UIBase.ActionTypes.Menu, New OBVEVO.UIBase.Action() {GridReport, ExportHistoryList}) With {.IsVisibleText = True}
 
 			Public Shared Function NewClaimMenu(ByVal deptorType As ObjectKind) As OBVEVO.UIBase.Action
 				If RegistryController.IsPhysicalProcedure() Then
@@ -447,7 +447,7 @@ Namespace CreditorClaims
 
 
 			Public Shared Function DistributeMoney(ByVal eEfrsbSetting As Boolean) As OBVEVO.UIBase.Action
-				Return New OBVEVO.UIBase.ActionToolbar("DistrributeMoney", "Распределить сумму", String.Empty, OBVEVO.UIBase.ActionTypes.DropDown, CreateQueueActions(eEfrsbSetting))
+				Return New OBVEVO.UIBase.ActionToolbar("DistrributeMoney", "Распределить сумму", String.Empty, OBVEVO.UIBase.ActionTypes.Menu, CreateQueueActions(eEfrsbSetting))
 			End Function
 
 
@@ -462,7 +462,7 @@ Namespace CreditorClaims
 					items = New OBVEVO.UIBase.Action() {MoveToFirstQueue, MoveToSecondQueue, MoveToThirdQueue, MoveToFourthQueue, MoveToFifthQueue}
 				End If
 
-				Return New OBVEVO.UIBase.ActionToolbar("MoveClaimToOtherQueueMenu", "Перенести в другую очередь", String.Empty, OBVEVO.UIBase.ActionTypes.DropDown, items) With {.IsVisibleText = True}
+				Return New OBVEVO.UIBase.ActionToolbar("MoveClaimToOtherQueueMenu", "Перенести в другую очередь", String.Empty, OBVEVO.UIBase.ActionTypes.Menu, items) With {.IsVisibleText = True}
 			End Function
 		End Class
 	End Class

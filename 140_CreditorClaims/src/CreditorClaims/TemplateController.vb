@@ -38,13 +38,13 @@ Public Class TemplateController
         Public Shared GroupByCategoryAction As Action = New Action(CommandNames.GroupByCategoryCommand, "категориям")
         Public Shared GroupByActionAction As Action = New Action(CommandNames.GroupByActionCommand, "мероприятиям")
 
-        Public Shared GroupByMenuAction As Action = New Action("GroupBy", "Группировать по", "", ActionTypes.Group_WithSubLevel_AllEnabled, {GroupByCategoryAction, GroupByActionAction})
+        Public Shared GroupByMenuAction As Action = New Action("GroupBy", "Группировать по", "", ActionTypes.Menu, {GroupByCategoryAction, GroupByActionAction})
 
-        Public Shared SearchAction As Action = New Action(CommandNames.SearchCommand, "Поиск", "", ActionTypes.Link)
+        Public Shared SearchAction As Action = New Action(CommandNames.SearchCommand, "Поиск", "", ActionTypes.DefaultAction)
         Public Shared ResizeAction As Action = New Action(CommandNames.ResizeCommand, "")
 
         Public Shared ExcludedAction As Action = New Action(CommandNames.ExcludedCommand, "Исключить/Включить", "active-inactive.gif")
-        Public Shared ShowExcludedAction As Action = New Action(CommandNames.ShowExcludedCommand, "Показывать исключенные шаблоны", "showarchive.gif", ActionTypes.Checkbox)
+        Public Shared ShowExcludedAction As Action = New Action(CommandNames.ShowExcludedCommand, "Показывать исключенные шаблоны", "showarchive.gif", ActionTypes.Checked)
     End Class
 
 #Region " Fields"

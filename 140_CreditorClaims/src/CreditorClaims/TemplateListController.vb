@@ -65,7 +65,7 @@ Public Class TemplateListController
         Public Shared GroupByActionAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(CommandNames.GroupByActionCommand, "мероприятиям")
         Public Shared GroupByMenuAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("GroupBy", "Группировать по", "", ActionTypes.Menu, New OBVEVO.UIBase.Action() {GroupByCategoryAction, GroupByActionAction})
 
-        Public Shared SearchAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(CommandNames.SearchCommand, "Поиск", "", ActionTypes.Text)
+        Public Shared SearchAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(CommandNames.SearchCommand, "Поиск", "", ActionTypes.TextBox)
     End Class
 
 #End Region

@@ -12,7 +12,7 @@ Public Class ItemsActionsView
         Get 
             ' A new add menu and array are built on every read. This add menu offers a new group,
             ' which the list view's does not.
-            Dim newItemsAdd As New ActionToolbar(ActionNames.NewItemsAction, "Добавить", String.Empty, ActionTypes.Other, New Action() {ActionDefinitions.NewObjectAction, ActionDefinitions.NewDebtAction, ActionDefinitions.NewGroupAction}) With {
+            Dim newItemsAdd As New ActionToolbar(ActionNames.NewItemsAction, "Добавить", String.Empty, ActionTypes.Menu, New Action() {ActionDefinitions.NewObjectAction, ActionDefinitions.NewDebtAction, ActionDefinitions.NewGroupAction}) With {
                     .IsAdd = True, .IsVisibleText = True}
             ' Array order is toolbar order. This view carries both the delete menu and the
             ' single-item delete.

@@ -11,7 +11,7 @@ Public Class ItemsActionsCompactView
     Public Overrides ReadOnly Property ToolbarActions() As Action()
         Get
             ' Same add menu as the grouped view but without the new-group entry.
-            Dim newItemsAdd = New ActionToolbar(ActionNames.NewItemsAction, "Добавить", String.Empty, ActionTypes.Other, New Action() {ActionDefinitions.NewObjectAction, ActionDefinitions.NewDebtAction}) With {
+            Dim newItemsAdd = New ActionToolbar(ActionNames.NewItemsAction, "Добавить", String.Empty, ActionTypes.Menu, New Action() {ActionDefinitions.NewObjectAction, ActionDefinitions.NewDebtAction}) With {
                     .IsAdd = True, .IsVisibleText = True}
             ' Deletion uses only the by-list delete, with no delete menu; the other buttons keep
             ' the grouped toolbar's order.

@@ -61,7 +61,7 @@ Namespace CreditorClaims
             For Each action As Action In actions
                 If action Is Nothing Then Continue For
 
-                If action.ActionType = ActionTypes.Separator Then
+                If action.ActionType = ActionTypes.Empty Then
                     menu.DropDownItems.Add(New ToolStripSeparator)
                     Continue For
                 End If

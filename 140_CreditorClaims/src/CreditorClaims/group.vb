@@ -174,7 +174,7 @@ Public Class SectionGroup
 					Me.Items.Add(tool)
 					Continue For
 				End If
-				If (sc.Command.ActionType = ActionTypes.SeparatorType) Then
+				If (sc.Command.ActionType = ActionTypes.Empty) Then
 					Me.Items.Add(New SeparatorMenuItem())
 				Else
 					Dim item As New NavigationTask(sc)
