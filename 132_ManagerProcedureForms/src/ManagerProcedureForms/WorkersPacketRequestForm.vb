@@ -61,9 +61,9 @@ Partial Public Class WorkersPacketRequestForm
         Me.procedureId = getProcId()
         Me.managerId = getManagerId()
         Me.requestType = packetRequestType
-        ' Both order types use the order title. Only NotifyOnly keeps the notice title from the
+        ' Both order types use the order title. Only Notification keeps the notice title from the
         ' designer.
-        If Me.requestType = TypeWorkerPacketRequest.OrderOnly OrElse Me.requestType = TypeWorkerPacketRequest.NotifyWithOrder Then
+        If Me.requestType = TypeWorkerPacketRequest.T8 OrElse Me.requestType = TypeWorkerPacketRequest.T8a Then
             MyBase.Text = "Приказ о расторжении трудового договора"
         End If
 
@@ -155,7 +155,7 @@ Partial Public Class WorkersPacketRequestForm
         Progress.CloseP()
         CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.tsEditingDocumentWorkPacket, Nothing)
         GoogleAnalytics.Instance().SendAction("Пакетная генерация запросов", "Редактирование",
-                                              String.Format("Редактирование {0} об увольнении сотрудников", If(requestType = TypeWorkerPacketRequest.NotifyOnly, "Уведомления", "Приказа")))
+                                              String.Format("Редактирование {0} об увольнении сотрудников", If(requestType = TypeWorkerPacketRequest.Notification, "Уведомления", "Приказа")))
         Me.Enabled = True
     End Sub
 
@@ -185,7 +185,7 @@ Partial Public Class WorkersPacketRequestForm
             ' A single worker with an order gets a file named by surname and initials. "Иванова
             ' Петра Сергеевича" gives "Иванова_ПС". Any other case gets the package name with the
             ' debtor's short name.
-            If workers.Length = 1 AndAlso requestType <> TypeWorkerPacketRequest.NotifyOnly Then
+            If workers.Length = 1 AndAlso requestType <> TypeWorkerPacketRequest.Notification Then
                 templateName = "Приказ_об_увольнении_{0}"
 
                 Dim arrFIO = workers(0).FullNameGenetive.Split(" "c)
@@ -201,7 +201,7 @@ Partial Public Class WorkersPacketRequestForm
                 fileNameU = GetNewFileName(String.Format(templateName, lfio))
             Else
                 templateName = "Пакет_{0}_об_увольнении_работников_{1}"
-                packFlagStr = If(requestType = TypeWorkerPacketRequest.NotifyOnly, "уведомлений", "приказов")
+                packFlagStr = If(requestType = TypeWorkerPacketRequest.Notification, "уведомлений", "приказов")
                 fileNameU = GetNewFileName(String.Format(templateName, packFlagStr, debtorName))
             End If
 
@@ -335,10 +335,10 @@ Partial Public Class WorkersPacketRequestForm
         End If
 
         Select Case templateType
-            Case TypeWorkerPacketRequest.OrderOnly
+            Case TypeWorkerPacketRequest.T8
                 amaCtrl.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.tsEditingNotificationPacketPacket, Nothing)
                 Exit Sub
-            Case TypeWorkerPacketRequest.NotifyWithOrder
+            Case TypeWorkerPacketRequest.T8a
                 amaCtrl.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.tsEditingOrderPacketPacket, Nothing)
                 Exit Sub
         End Select
@@ -368,7 +368,7 @@ Partial Public Class WorkersPacketRequestForm
         Progress.CloseP()
         CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.tsPrintDocumentWorkPacket, Nothing)
         GoogleAnalytics.Instance().SendAction("Пакетная генерация запросов", "Печать",
-                                            String.Format("Печать {0} об увольнении сотрудников", If(requestType = TypeWorkerPacketRequest.NotifyOnly, "Уведомления", "Приказа")))
+                                            String.Format("Печать {0} об увольнении сотрудников", If(requestType = TypeWorkerPacketRequest.Notification, "Уведомления", "Приказа")))
 
         Me.Enabled = True
     End Sub
@@ -394,7 +394,7 @@ Partial Public Class WorkersPacketRequestForm
             Dim fileNameU As String = String.Empty
 
             'при формировании "Приказа" в название файла дописывалась Фамилия первого работника.
-            If workers.Length = 1 AndAlso requestType <> TypeWorkerPacketRequest.NotifyOnly Then
+            If workers.Length = 1 AndAlso requestType <> TypeWorkerPacketRequest.Notification Then
 
                 templateName = "Приказ_об_увольнении_{0}"
                 Dim arrFIO = workers(0).FullNameGenetive.Split(" "c)
@@ -411,7 +411,7 @@ Partial Public Class WorkersPacketRequestForm
                 fileNameU = GetNewFileName(String.Format(templateName, lfio))
             Else
                 templateName = "Пакет_{0}_об_увольнении_работников_{1}"
-                packFlagStr = If(requestType = TypeWorkerPacketRequest.NotifyOnly, "уведомлений", "приказов")
+                packFlagStr = If(requestType = TypeWorkerPacketRequest.Notification, "уведомлений", "приказов")
                 fileNameU = GetNewFileName(String.Format(templateName, packFlagStr, debtorName))
             End If
 
@@ -739,7 +739,7 @@ Partial Public Class WorkersPacketRequestForm
                 'Только у кого пустая дата приказа
                 If worker.Isorder_dateNull Then
                     'Не включаем в список тех, у кого есть уведомление
-                    If requestType <> TypeWorkerPacketRequest.NotifyOnly OrElse worker.Isdate_notificationNull Then
+                    If requestType <> TypeWorkerPacketRequest.Notification OrElse worker.Isdate_notificationNull Then
                         Dim sbFullFio As StringBuilder = New StringBuilder()
                         ' Only non-empty name parts are joined, with one space between them, so a
                         ' missing first name gives "Lastname Middlename".
@@ -908,7 +908,7 @@ Partial Public Class WorkersPacketRequestForm
         Dim newFileName = fileName
 
         Dim filePath As String
-        If (requestType = TypeWorkerPacketRequest.NotifyOnly) Then
+        If (requestType = TypeWorkerPacketRequest.Notification) Then
             filePath = Approvals.AMALetterHelpers.GetFileStoragePath(Me.managerProcId, DBCommon.MailTypeEnum.MailOut)
         Else
             filePath = FileStorageBO.GetWorkerOrdersPath(Me.managerProcId)
@@ -938,7 +938,7 @@ Partial Public Class WorkersPacketRequestForm
 
         ' Notices get their own subfolder named after the file in outgoing mail storage. Orders
         ' all share one worker orders folder.
-        If requestType = TypeWorkerPacketRequest.NotifyOnly Then
+        If requestType = TypeWorkerPacketRequest.Notification Then
             filePath = Approvals.AMALetterHelpers.GetFileStoragePath(managerProcId, DBCommon.MailTypeEnum.MailOut)
             filePath = Path.Combine(filePath, fileName)
         Else

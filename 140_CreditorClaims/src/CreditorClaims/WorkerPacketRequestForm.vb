@@ -61,7 +61,7 @@ Public Class WorkerPacketRequestForm
         Me._procedureId = GetProcId()
         Me._managerId = GetManagerId()
         Me._requestType = requestType
-        If Me._requestType = TypeWorkerPacketRequest.PacketDismissOrder OrElse Me._requestType = TypeWorkerPacketRequest.PacketDismissOrderGroup Then
+        If Me._requestType = TypeWorkerPacketRequest.T8 OrElse Me._requestType = TypeWorkerPacketRequest.T8a Then
             Me.Text = "Приказ о расторжении трудового договора"
         End If
         AddHandler Me.Load, AddressOf OnFormLoad
@@ -143,7 +143,7 @@ Public Class WorkerPacketRequestForm
     Public Sub OnOpenRequestWordCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
         Progress.CloseP()
         CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(36, Nothing)
-        GoogleAnalytics.Instance().SendAction("Пакетная генерация запросов", "Редактирование", $"Редактирование {If(Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification, "Уведомления", "Приказа")} об увольнении сотрудников")
+        GoogleAnalytics.Instance().SendAction("Пакетная генерация запросов", "Редактирование", $"Редактирование {If(Me._requestType = TypeWorkerPacketRequest.Notification, "Уведомления", "Приказа")} об увольнении сотрудников")
         Me.Enabled = True
     End Sub
 
@@ -168,7 +168,7 @@ Public Class WorkerPacketRequestForm
             ' multi-worker orders use the package name with the debtor's short name. For example,
             ' FullNameGenetive "Фамилии Имени Отчества" gives "Приказ_об_увольнении_Фамилии_ИО"
             ' before GetNextFileNameTmp appends the time suffix.
-            If workers.Length = 1 AndAlso Me._requestType <> TypeWorkerPacketRequest.PacketDismissNotification Then
+            If workers.Length = 1 AndAlso Me._requestType <> TypeWorkerPacketRequest.Notification Then
                 namePattern = "Приказ_об_увольнении_{0}"
                 Dim nameParts = workers(0).FullNameGenetive.Split(" "c)
                 Dim formatFileName = nameParts(0)
@@ -182,7 +182,7 @@ Public Class WorkerPacketRequestForm
                 fileName = GetNextFileNameTmp(String.Format(namePattern, formatFileName))
             Else
                 namePattern = "Пакет_{0}_об_увольнении_работников_{1}"
-                fileNamePart = If(Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification, "уведомлений", "приказов")
+                fileNamePart = If(Me._requestType = TypeWorkerPacketRequest.Notification, "уведомлений", "приказов")
                 fileName = GetNextFileNameTmp(String.Format(namePattern, fileNamePart, safeOwnerName))
             End If
             ' The HTML and its "_files" folder sit side by side in the temp folder. The image
@@ -316,9 +316,9 @@ Public Class WorkerPacketRequestForm
         Dim form = CType(AMABaseController.Instance, MainController)
         If [Enum].IsDefined(GetType(TypeWorkerPacketRequest), t8TemplateType) Then
             Select Case CType(t8TemplateType, TypeWorkerPacketRequest)
-                Case TypeWorkerPacketRequest.PacketDismissOrder
+                Case TypeWorkerPacketRequest.T8
                     form.DoSendStatisticToDatamart(186, Nothing)
-                Case TypeWorkerPacketRequest.PacketDismissOrderGroup
+                Case TypeWorkerPacketRequest.T8a
                     form.DoSendStatisticToDatamart(187, Nothing)
             End Select
 
@@ -346,7 +346,7 @@ Public Class WorkerPacketRequestForm
     Private Sub PrintWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
         Progress.CloseP()
         CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(35, Nothing)
-        GoogleAnalytics.Instance().SendAction("Пакетная генерация запросов", "Печать", $"Печать {If(Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification, "Уведомления", "Приказа")} об увольнении сотрудников")
+        GoogleAnalytics.Instance().SendAction("Пакетная генерация запросов", "Печать", $"Печать {If(Me._requestType = TypeWorkerPacketRequest.Notification, "Уведомления", "Приказа")} об увольнении сотрудников")
         Me.Enabled = True
     End Sub
 
@@ -374,7 +374,7 @@ Public Class WorkerPacketRequestForm
             Dim namePattern = String.Empty
             Dim fileNamePart = String.Empty
             Dim fileName = String.Empty
-            If workers.Length = 1 AndAlso Me._requestType <> TypeWorkerPacketRequest.PacketDismissNotification Then
+            If workers.Length = 1 AndAlso Me._requestType <> TypeWorkerPacketRequest.Notification Then
                 namePattern = "Приказ_об_увольнении_{0}"
                 Dim nameParts = workers(0).FullNameGenetive.Split(" "c)
                 Dim formatFileName = nameParts(0)
@@ -388,7 +388,7 @@ Public Class WorkerPacketRequestForm
                 fileName = GetNextFileNameTmp(String.Format(namePattern, formatFileName))
             Else
                 namePattern = "Пакет_{0}_об_увольнении_работников_{1}"
-                fileNamePart = If(Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification, "уведомлений", "приказов")
+                fileNamePart = If(Me._requestType = TypeWorkerPacketRequest.Notification, "уведомлений", "приказов")
                 fileName = GetNextFileNameTmp(String.Format(namePattern, fileNamePart, safeOwnerName))
             End If
 
@@ -715,7 +715,7 @@ Public Class WorkerPacketRequestForm
                 ' Only workers without an order date are listed. For notifications, workers that
                 ' already have a notification date are excluded as well.
                 If worker.Isorder_dateNull() Then
-                    If Not Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification OrElse worker.Isdate_notificationNull() Then
+                    If Not Me._requestType = TypeWorkerPacketRequest.Notification OrElse worker.Isdate_notificationNull() Then
                         ' Non-empty name parts are joined with single spaces, last name first.
                         Dim fullname = New Text.StringBuilder()
                         If Not worker.IslastnameNull() And worker.lastname IsNot String.Empty Then
@@ -865,7 +865,7 @@ Public Class WorkerPacketRequestForm
         Dim index As Integer = 0
         Dim file As String = baseName
         Dim dir As String
-        If Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification Then
+        If Me._requestType = TypeWorkerPacketRequest.Notification Then
             dir = CorrespondenceFolders.GetMailTypeFolder(Me._manProcId, DBCommon.MailTypeEnum.MailOut)
         Else
             dir = FileStorageBO.GetWorkerOrdersPath(Me._manProcId)
@@ -894,7 +894,7 @@ Public Class WorkerPacketRequestForm
 
     Private Function GetCurrentFilePath(fileName As String) As String
         Dim resultFolder As String = String.Empty
-        If Me._requestType = TypeWorkerPacketRequest.PacketDismissNotification Then
+        If Me._requestType = TypeWorkerPacketRequest.Notification Then
             resultFolder = CorrespondenceFolders.GetMailTypeFolder(Me._manProcId, DBCommon.MailTypeEnum.MailOut)
             ' Each notification package gets its own subfolder named after the file, while orders
             ' are stored directly in the shared orders folder.
