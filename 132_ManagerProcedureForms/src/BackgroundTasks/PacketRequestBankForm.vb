@@ -327,7 +327,7 @@ Namespace BackgroundTasks
                         Dim currentProcedureDebtorName = $"Пакет_запросов_в_банк_для_{PathHelper2.ReplaceInvalidChars(debtorName, "_"c)}"
                         Dim procedureID = CurrentState.ManProcId
                         LogsController.AddInfoToLogAboutGenerationDocument(procedureID, currentId, currentProcedureDebtorName, Path.GetDirectoryName(pathList.FirstOrDefault()), Guid.Empty,
-                                                                           ActionType.Create, SectionType.Document, "Document")
+                                                                           ActionType.CreateRecord, SectionType.Documents, "Document")
                     Catch ex As Exception
                         pr = False
                         Alert.ErrorMessage(Me, ex)

@@ -325,7 +325,7 @@ Namespace ManagerProcedureForms
       ' Запись в лог.
       RefreshParams()
       LogsController.AddInfoToLogAboutGenerationDocument(_procedureId, FolderId,
-                                                         GetSelectedDocument.name, tPath, GetSelectedDocument.document_id, Logs.ActionType.Generation,
+                                                         GetSelectedDocument.name, tPath, GetSelectedDocument.document_id, Logs.ActionType.GenerateDocument,
                                                          Logs.SectionType.ManagerProcedureActionDoc, "Document")
       SendStatistic(DMStatisticSections.GenerateDocxDocument)
     End Sub

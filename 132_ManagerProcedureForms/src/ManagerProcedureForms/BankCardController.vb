@@ -215,7 +215,7 @@ Namespace ManagerProcedureForms
                         DebtorBankCardBO.Delete(card.card_id)
 
                         GARTARO.Data.CS.ActionLog.Controllers.ActionLogController.TrySaveDebtorBankCardInfoInDB(MyState.ManProcID, WorkspaceState.CurrentUser.Id,
-                                                                                                 ActionType.Delete, card,
+                                                                                                 ActionType.DeleteRecord, card,
                                                                                                  Nothing)
 
                     Next

@@ -430,16 +430,16 @@ Partial Public Class CreditorsNotificationForm
                             LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                                fname, splitFilePath,
                                                                                Nothing,
-                                                                               ActionType.PrintDocument,
-                                                                               SectionType.CreditorsRegister,
+                                                                               ActionType.GenerateDocument,
+                                                                               SectionType.CreditorClaims,
                                                                                "Document")
                         Else
                             ComBO.OpenWordDocument(htmlDoc, True, False, False, False, False, "")
                             LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                                fname, htmlDoc,
                                                                                Nothing,
-                                                                               ActionType.PrintDocument,
-                                                                               SectionType.CreditorsRegister,
+                                                                               ActionType.GenerateDocument,
+                                                                               SectionType.CreditorClaims,
                                                                                "Document")
                         End If
                     End If
@@ -652,8 +652,8 @@ Partial Public Class CreditorsNotificationForm
                             LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                                fname, total_pdfPath,
                                                                                Nothing,
-                                                                               ActionType.PrintDocument,
-                                                                               SectionType.CreditorsRegister,
+                                                                               ActionType.GenerateDocument,
+                                                                               SectionType.CreditorClaims,
                                                                                "Document")
                         End If
                     End If
@@ -792,8 +792,8 @@ Partial Public Class CreditorsNotificationForm
                         LogsController.AddInfoToLogAboutGenerationDocument(CurrentAmaState.ManProcId, WorkspaceState.CurrentUser?.Id,
                                                                            name, destPdfPath,
                                                                            Nothing,
-                                                                           ActionType.PrintDocument,
-                                                                           SectionType.CreditorsRegister,
+                                                                           ActionType.GenerateDocument,
+                                                                           SectionType.CreditorClaims,
                                                                            "Document")
                     Next
 

@@ -159,7 +159,7 @@ Partial Public Class DebtorCardForm
                 analytics.SendAction(category, action, label)
             End If
             DebtorBankCardBO.Create(cardData)
-            ActionLogController.TrySaveDebtorBankCardInfoInDB(_idProcedure, _idManagerProcedure, ActionType.Insert, cardRow, Nothing)
+            ActionLogController.TrySaveDebtorBankCardInfoInDB(_idProcedure, _idManagerProcedure, ActionType.CreateRecord, cardRow, Nothing)
         Else
             Dim cardData = DebtorBankCardBO.GetById(_idCard)
             Dim cardRow = cardData.DebtorBankCard.FirstOrDefault
@@ -172,7 +172,7 @@ Partial Public Class DebtorCardForm
             LoadPropertiesFromWebPage(cardRow, data)
             DebtorBankCardBO.Update(cardData)
 
-            ActionLogController.TrySaveDebtorBankCardInfoInDB(_idProcedure, _idManagerProcedure, ActionType.Update, cardRow, oldCardRow)
+            ActionLogController.TrySaveDebtorBankCardInfoInDB(_idProcedure, _idManagerProcedure, ActionType.EditRecord, cardRow, oldCardRow)
         End If
         ' OK signals the caller that a card was saved. Early returns leave DialogResult unset.
         DialogResult = DialogResult.OK

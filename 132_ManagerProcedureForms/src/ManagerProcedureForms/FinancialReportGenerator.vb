@@ -820,7 +820,7 @@ Public Class FinancialReportGenerator
             If (LicenseState.LicenseState.IsTrial AndAlso isTest) Then
                 OBVEVO.Reports.BO.ComBO.OpenDocumentInPDF(testSaveasExe)
                 ProcArgs.State = State.FinishedLoading
-                LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.Generate, SectionType.Documents, "Document")
+                LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
             Else
                 '##############################
                 '##start document with file####
@@ -828,7 +828,7 @@ Public Class FinancialReportGenerator
                 Dim msWordApplicationForStartDoc As New Word.ApplicationClass
                 msWordApplicationForStartDoc.Visible = False
                 msWordApplicationForStartDoc.Options.ConfirmConversions = False
-                LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.Generate, SectionType.Documents, "Document")
+                LogsController.AddInfoToLogAboutGenerationDocument(mdlManProc, mdlDocId, nameDoc, testSaveasExe, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
                 ProcArgs.State = State.FinishedLoading
                 msWordApplicationForStartDoc.Visible = True
                 msWordApplicationForStartDoc.Documents.Open(testSaveasExe)

@@ -302,7 +302,7 @@ Namespace ManagerProcedureForms
                     EfrsbDemandController.DeleteAllByManProcId(Me.ManProcId, DB.g_Connection, Nothing)
                     CurrentAction = ProcedureNotice.ProcedureDelete
                     HasUnsavedContinuation = False
-                    LogsController.RecordNewLogInfo(_manProcId, WorkspaceState.CurrentUser.Id, ActionType.Delete, SectionType.ManagerProcInfo, comment, "ManagerProcedure", _manProcId)
+                    LogsController.RecordNewLogInfo(_manProcId, WorkspaceState.CurrentUser.Id, ActionType.DeleteRecord, SectionType.ManagerProcInfo, comment, "ManagerProcedure", _manProcId)
 
                     Me.Close()
                 Catch ex As IOException

@@ -1224,7 +1224,7 @@ Public Class ManagerReportPreviewForm2
                     Dim tFileInfo = New FileInfo(reportCopying)
                     Dim fileName = tFileInfo.Name
                     ' Логируем создание файла (открытие файла отчета)
-                    LogsController.AddInfoToLogAboutGenerationDocument(main_doc_id, proc_id, fileName, reportCopying, Nothing, ActionType.Open, SectionType.Document, "Document")
+                    LogsController.AddInfoToLogAboutGenerationDocument(main_doc_id, proc_id, fileName, reportCopying, Nothing, ActionType.GenerateDocument, SectionType.Documents, "Document")
                 End If
             Else
                 DrawMessageInProgressForm("Произошла ошибка при формированиие отчета в PDF")
@@ -1368,7 +1368,7 @@ Public Class ManagerReportPreviewForm2
             Dim userReports As FileInfo = New FileInfo(outputFile)
             Dim fileName As String = userReports.Name
             ' Пишем в лог информацию об открытии файла (формирование отчета в Word)
-            LogsController.AddInfoToLogAboutGenerationDocument(main_doc_id, proc_id, fileName, outputFile, Nothing, ActionType.Open, SectionType.Document, "Document")
+            LogsController.AddInfoToLogAboutGenerationDocument(main_doc_id, proc_id, fileName, outputFile, Nothing, ActionType.GenerateDocument, SectionType.Documents, "Document")
         End If
     End Sub
 

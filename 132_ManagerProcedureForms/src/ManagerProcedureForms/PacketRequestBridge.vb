@@ -231,7 +231,7 @@ Public Class PacketRequestBridge
         Dim fileItemInfo As FileInfo
         For Each docPath In validFilePath
             fileItemInfo = New FileInfo(docPath)
-            LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, WorkspaceState.CurrentUser?.Id, fileItemInfo.Name, docPath, Guid.Empty, ActionType.Generate, SectionType.Documents, "Document")
+            LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, WorkspaceState.CurrentUser?.Id, fileItemInfo.Name, docPath, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
         Next
     End Sub
 

@@ -751,7 +751,7 @@ Partial Public Class PacketRequestForm
             Dim currentManagerId As Guid? = WorkspaceState.CurrentUser?.Id
             ' Requires a current manager, because Value throws InvalidOperationException when it
             ' is missing.
-            LogsController.AddInfoToLogAboutGenerationDocument(SessionState.ManProcId, currentManagerId.Value, wordPath, wordPath2, Guid.Empty, ActionType.Generating, SectionType.CourtDocument, "Document")
+            LogsController.AddInfoToLogAboutGenerationDocument(SessionState.ManProcId, currentManagerId.Value, wordPath, wordPath2, Guid.Empty, ActionType.GenerateDocument, SectionType.CourtDocument, "Document")
 
         Catch ex As PathTooLongException
             Alert.Warning(Me, ex.Message)

@@ -305,7 +305,7 @@ Public Class RequestPackageGenerator
                 _wordDocument.SaveAs(savePath, 17)
             End If
             ' The log entry is written only after SaveAs returned without an exception.
-            LogsController.AddInfoToLogAboutGenerationDocument(_managerProcedureId, _initiatorId, documentName, savePath, Guid.Empty, ActionType.Generation, SectionType.Documents, "Document")
+            LogsController.AddInfoToLogAboutGenerationDocument(_managerProcedureId, _initiatorId, documentName, savePath, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
 
         Catch ex As PathTooLongException
             Alert.Warning(_owner, "Слишком длинный путь. Укажите другой путь для сохранения документов.")

@@ -308,11 +308,11 @@ Partial Public Class WorkersPacketRequestForm
 
                 ' Logged under the procedure currently selected in the main window, with the
                 ' current manager, who may be empty.
-                AddInfoToLogAboutGenerationDocument(CurrentState.ManProcId, WorkspaceState.CurrentUser?.Id, fileNameU, filePath, Guid.Empty, Logs.ActionType.Generate, Logs.SectionType.WorkersPacketRequest, "Document")
+                AddInfoToLogAboutGenerationDocument(CurrentState.ManProcId, WorkspaceState.CurrentUser?.Id, fileNameU, filePath, Guid.Empty, Logs.ActionType.GenerateDocument, Logs.SectionType.PacketRequest, "Document")
             Else
                 ComBO.OpenWordDocument(wordFilePath, True, False, False, False, False, "")
 
-                AddInfoToLogAboutGenerationDocument(CurrentState.ManProcId, WorkspaceState.CurrentUser?.Id, fileNameU, wordFilePath, Guid.Empty, Logs.ActionType.Generate, Logs.SectionType.WorkersPacketRequest, "Document")
+                AddInfoToLogAboutGenerationDocument(CurrentState.ManProcId, WorkspaceState.CurrentUser?.Id, fileNameU, wordFilePath, Guid.Empty, Logs.ActionType.GenerateDocument, Logs.SectionType.PacketRequest, "Document")
             End If
         Catch err As UnauthorizedAccessException
             Alert.Warning(Me, err.Message)

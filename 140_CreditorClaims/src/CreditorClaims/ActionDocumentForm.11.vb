@@ -268,7 +268,7 @@ Partial Public Class ActionDocumentForm
 
 
         LogsController.AddInfoToLogAboutGenerationDocument(_managerProcedureId, _projectGroupId, GetSelectedDocument.name, file, GetSelectedDocument.document_id, _
-                                                            Logs.ActionType.Created, Logs.SectionType.Document, "Document")
+                                                            Logs.ActionType.CreateRecord, Logs.SectionType.Documents, "Document")
 
         SendDatamartStatistic(DMStatisticSections.CreateServiceDocument)
     End Sub

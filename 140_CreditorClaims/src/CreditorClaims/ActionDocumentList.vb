@@ -151,7 +151,7 @@ Public Class ActionDocumentList
             ' The add is logged with the first row found by document id alone, looked up after the
             ' add.
             Dim result = ActionDocumentBO.GetByDocumentId(createDocumentForm.DocumentID, Nothing).ActionDocument.FirstOrDefault()
-            ActionDocumentLogger.LogDocumentAction(result, ActionType.Add)
+            ActionDocumentLogger.LogDocumentAction(result, ActionType.CreateRecord)
         End If
     End Sub
 

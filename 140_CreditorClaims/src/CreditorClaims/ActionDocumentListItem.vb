@@ -56,7 +56,7 @@ Public Class ActionDocumentListItem
         ' The row is read before Delete so the log records the link as it was.
         Dim result = ActionDocumentBO.GetByDocumentId(Me.documentID, Nothing).ActionDocument.FirstOrDefault()
         ActionDocumentBO.Delete(Me.procedureID, Me.actionID, Me.documentID)
-        ActionDocumentLogger.LogDocumentAction(result, ActionType.Delete)
+        ActionDocumentLogger.LogDocumentAction(result, ActionType.DeleteRecord)
         ' The owning list rebuilds itself on this event.
         RaiseEvent DeleteItemEvent()
     End Sub

@@ -130,7 +130,7 @@ Public Class CardListController
                 OBVEVO.Data.BO.DebtorBankCardBO.Delete(dr.card_id)
                 ' Each deletion is logged right after it, row by row, with the deleted row as
                 ' data.
-                GARTARO.Data.CS.ActionLog.Controllers.ActionLogController.TrySaveDebtorBankCardInfoInDB(MyState.ManProcID, WorkspaceState.CurrentUser.Id, OBVEVO.Domain.Logs.ActionType.Delete, dr, Nothing)
+                GARTARO.Data.CS.ActionLog.Controllers.ActionLogController.TrySaveDebtorBankCardInfoInDB(MyState.ManProcID, WorkspaceState.CurrentUser.Id, OBVEVO.Domain.Logs.ActionType.DeleteRecord, dr, Nothing)
             Next
             DoCommand("Refresh")
         End If

@@ -188,7 +188,7 @@ Public Class DebtorCardForm
             DebtorBankCardBO.Create(ds)
 
             ' Сохраняем состояние
-            ActionLogController.TrySaveDebtorBankCardInfoInDB(_processId, _managerId, ActionType.added, cardRow, Nothing)
+            ActionLogController.TrySaveDebtorBankCardInfoInDB(_processId, _managerId, ActionType.CreateRecord, cardRow, Nothing)
         Else
             Dim cardDS As DebtorBankCardDS = DebtorBankCardBO.GetById(_debtorBankCardId)
             ' A card deleted since the form opened makes the save throw instead of creating a new
@@ -206,7 +206,7 @@ Public Class DebtorCardForm
             UpdateBakCardRow(debtorBankCardOldRow, deserializedResult)
             DebtorBankCardBO.Update(cardDS)
             ' The edited row is passed first and the pre-edit copy second.
-            ActionLogController.TrySaveDebtorBankCardInfoInDB(_processId, _managerId, ActionType.edited, debtorBankCardOldRow, debtorBankCardOldCopyRow)
+            ActionLogController.TrySaveDebtorBankCardInfoInDB(_processId, _managerId, ActionType.EditRecord, debtorBankCardOldRow, debtorBankCardOldCopyRow)
         End If
         ' Only a completed save returns OK. Closing through CloseDebtorCardExternal returns
         ' without OK.

@@ -684,11 +684,11 @@ Namespace CreditorClaims
             If row.group_id = DBCommon.GetGuid(OBVEVO.Data.DBCommon.SystemItemGroups.DeptorsDebt) Then
                 Dim dsRow As DeptorsDebtDS.DeptorsDebtRow = BO.DeptorDebtsBO.GetByID(row.item_id).DeptorsDebt(0)
                 Global.OBVEVO.Data.BO.DeptorDebtsBO.Delete(row.item_id)
-                Global.GARTARO.Data.CS.ActionLog.Controllers.ActionLogController.TrySaveDebtorDebtInfoInDB(AMAState.ManProcId, WorkspaceState.CurrentUser.Id, OBVEVO.Domain.Logs.ActionType.Удаление,
+                Global.GARTARO.Data.CS.ActionLog.Controllers.ActionLogController.TrySaveDebtorDebtInfoInDB(AMAState.ManProcId, WorkspaceState.CurrentUser.Id, OBVEVO.Domain.Logs.ActionType.DeleteRecord,
                                                                                                        dsRow, Nothing)
             Else
                 OBVEVO.Data.BO.ItemListBO.Delete(row.item_id)
-                Global.GARTARO.Data.CS.ActionLog.Controllers.ActionLogController.TrySaveItemListInfoInDB(AMAState.ManProcId, WorkspaceState.CurrentUser.Id, OBVEVO.Domain.Logs.ActionType.Удаление,
+                Global.GARTARO.Data.CS.ActionLog.Controllers.ActionLogController.TrySaveItemListInfoInDB(AMAState.ManProcId, WorkspaceState.CurrentUser.Id, OBVEVO.Domain.Logs.ActionType.DeleteRecord,
                                                                                                      row, Nothing)
             End If
 

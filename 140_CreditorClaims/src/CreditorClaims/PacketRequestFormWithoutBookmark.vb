@@ -1873,7 +1873,7 @@ Partial Public Class PacketRequestForm
                                                                    saveFolderName,
                                                                    saveFileName,
                                                                    Nothing,
-                                                                   ActionType.CreateNew,
+                                                                   ActionType.CreateRecord,
                                                                    SectionType.PacketRequest,
                                                                    "Document")
 

@@ -772,12 +772,12 @@ Namespace CreditorClaims
                 If (Launcher.Host.IsTrial = True AndAlso isTestUser <> False) Then
                     ComBO.OpenDocumentInPDF(destinationPath)
                     ProcArgs.State = Sys.State.Complit
-                    LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, _dificationId, destinationFileName, destinationPath, Guid.Empty, ActionType.GenerationDocument, SectionType.FinancialAnalysis, "Document")
+                    LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, _dificationId, destinationFileName, destinationPath, Guid.Empty, ActionType.GenerateDocument, SectionType.FinancialAnalysis, "Document")
                 Else
                     Dim wordApplication As New Word.ApplicationClass
                     wordApplication.Visible = False
                     wordApplication.Options.ConfirmConversions = False
-                    LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, _dificationId, destinationFileName, destinationPath, Guid.Empty, ActionType.GenerationDocument, SectionType.FinancialAnalysis, "Document")
+                    LogsController.AddInfoToLogAboutGenerationDocument(_manProcId, _dificationId, destinationFileName, destinationPath, Guid.Empty, ActionType.GenerateDocument, SectionType.FinancialAnalysis, "Document")
 
                     ProcArgs.State = Sys.State.Complit
                     wordApplication.Visible = True

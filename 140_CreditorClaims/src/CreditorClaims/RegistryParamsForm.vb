@@ -321,8 +321,8 @@ Public Class RegistryParamsForm
     If String.IsNullOrEmpty(saveFilePath) Then Exit Sub
 
     Dim fileName = (New System.IO.FileInfo(saveFilePath)).Name
-    Dim actionCode = ActionType.Generate
-    Dim sectionCode = SectionType.Document
+    Dim actionCode = ActionType.GenerateDocument
+    Dim sectionCode = SectionType.Documents
 
     AddInfoToLogAboutGenerationDocument(_procTypeID, _procID, fileName, saveFilePath, Nothing, actionCode, sectionCode, "Document")
   End Sub

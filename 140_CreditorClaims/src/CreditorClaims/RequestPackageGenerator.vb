@@ -406,7 +406,7 @@ Public Class RequestPackageGenerator
             End If
 
             ' The log entry records the final path, which may be the shortened one.
-            LogsController.AddInfoToLogAboutGenerationDocument(ProcedureId, UserId, documentName, pdfPath, Nothing, ActionType.Generation, SectionType.OfficialDoc, "Document")
+            LogsController.AddInfoToLogAboutGenerationDocument(ProcedureId, UserId, documentName, pdfPath, Nothing, ActionType.GenerateDocument, SectionType.OfficialDoc, "Document")
         Catch pathException As PathTooLongException
             Alert.Warning(Owner, "Слишком длинный путь. Укажите другой путь для сохранения документов.")
             Logger.Error($"Не удалось создать PDF файл {Path.GetFileNameWithoutExtension(htmlPath) & ".pdf"}", pathException)

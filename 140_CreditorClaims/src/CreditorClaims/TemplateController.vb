@@ -285,7 +285,7 @@ Public Class TemplateController
 
                 IO.File.Delete(IO.Path.Combine(Settings.Instance.UserTemplateFolder(True), row.template))
 
-                LogDocumentInfo(row, Logs.ActionType.Delete)
+                LogDocumentInfo(row, Logs.ActionType.DeleteRecord)
 
                 DoCommand("Refresh")
             End If
@@ -335,7 +335,7 @@ Public Class TemplateController
             Dim usRow As DocumentDS.DocumentRow = dsUsTmpl.Document.FirstOrDefault()
             If Not usRow Is Nothing Then
                 usRow.elems = MyState.CurrentTemplate.groupname
-                LogDocumentInfo(usRow, Logs.ActionType.Insert)
+                LogDocumentInfo(usRow, Logs.ActionType.CreateRecord)
             End If
 
             ' CurrentTemplate is switched to the new document so that EditTemplateInWord, which

@@ -290,11 +290,11 @@ Public Class WorkerPacketRequestForm
                 ' Keeps a hidden read-only "orig" copy beside the editable document.
                 Me.CreateReadOnlyTemplate(docFileName)
                 ComBO.OpenWordDocument(docFileName, True, False, False, False, False, "")
-                LogsController.AddInfoToLogAboutGenerationDocument(AMAState.ManProcId, WorkspaceState.CurrentUser?.Id, fileName, docFileName, Guid.Empty, ActionType.Generation, SectionType.Workers, "Document")
+                LogsController.AddInfoToLogAboutGenerationDocument(AMAState.ManProcId, WorkspaceState.CurrentUser?.Id, fileName, docFileName, Guid.Empty, ActionType.GenerateDocument, SectionType.Workers, "Document")
             Else
                 ' Открытие документа Word с временным именем
                 ComBO.OpenWordDocument(tmpNewFile, True, False, False, False, False, "")
-                LogsController.AddInfoToLogAboutGenerationDocument(AMAState.ManProcId, WorkspaceState.CurrentUser?.Id, fileName, tmpNewFile, Guid.Empty, ActionType.Generation, SectionType.Workers, "Document")
+                LogsController.AddInfoToLogAboutGenerationDocument(AMAState.ManProcId, WorkspaceState.CurrentUser?.Id, fileName, tmpNewFile, Guid.Empty, ActionType.GenerateDocument, SectionType.Workers, "Document")
             End If
 
         Catch ex As UnauthorizedAccessException
