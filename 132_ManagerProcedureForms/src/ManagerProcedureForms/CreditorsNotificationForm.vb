@@ -511,7 +511,7 @@ Partial Public Class CreditorsNotificationForm
                             ' with one of the listed legal-form prefixes.
                             If CurrentAmaState.DebtorName = name Then
                                 If name.StartsWith("ИП ") OrElse name.StartsWith("ООО ") OrElse name.StartsWith("ПАО ") Then
-                                    envelopeData.ToName = StringUtils.GetTextToPadezh(name, Padezh.Dative)
+                                    envelopeData.ToName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(name, Padezh.Dative)
                                 Else
                                     Dim custDeclensionInfo = OBVEVO.Data.BO.DebtorDeclension.GetNameDeclension(deptor, Nothing, Nothing)
                                     envelopeData.ToName = Global.GARTARO.NameDeclension.Core.DeclensionUtils.GetFullName(custDeclensionInfo, Padezh.Dative)
@@ -530,7 +530,7 @@ Partial Public Class CreditorsNotificationForm
                                 Next
 
                                 If Not isNot_rodDet_logic Then
-                                    envelopeData.ToName = StringUtils.GetTextToPadezh(name, Padezh.Dative)
+                                    envelopeData.ToName = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(name, Padezh.Dative)
                                 End If
                             End If
                         End If
@@ -929,7 +929,7 @@ Partial Public Class CreditorsNotificationForm
         Dim result = New CreditorsNotificationContentModel With {
                 .DebtorInfo = OBVEVO.Data.BO.DeptorBO.GetDebtorInfo(_deptorId),
                 .ManagerInfo = OBVEVO.Data.BO.ManagerBO.GetManagerInfo(_managerId),
-                .ProcedureInfo = OBVEVO.Data.ManagerProcedure.Controllers.ManagerProcedureController.GetManagerProcedureInfo(_manProcId),
+                .ProcedureInfo = OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(_manProcId),
                 .AcceptApplicationDate = If(IsDBNull(ManProcRowCache("declaration_date")), String.Empty, DBCommon.StringDBValue(ManProcRowCache, "declaration_date", DBCommon.DBTypeEnum.[Date])),
                 .PublishInfo = New PublishInfo With {
                     .Number = If(ManProcRowCache.Isnewspaper_noNull(), String.Empty, ManProcRowCache.newspaper_no),

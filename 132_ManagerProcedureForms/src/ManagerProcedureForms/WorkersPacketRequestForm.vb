@@ -61,7 +61,7 @@ Partial Public Class WorkersPacketRequestForm
         Me.procedureId = getProcId()
         Me.managerId = getManagerId()
         Me.requestType = packetRequestType
-        ' Both order types use the order title. Only NotifyOnly keeps the notice title from the
+        ' Both order types use the order title. Only Notification keeps the notice title from the
         ' designer.
         If Me.requestType = TypeWorkerPacketRequest.T8 OrElse Me.requestType = TypeWorkerPacketRequest.T8a Then
             MyBase.Text = "Приказ о расторжении трудового договора"
@@ -559,7 +559,7 @@ Partial Public Class WorkersPacketRequestForm
                                 If nameTo.StartsWith("ИП ") OrElse nameTo.StartsWith("ООО ") OrElse nameTo.StartsWith("ПАО ") Then
                                     isFIO = False
                                 End If
-                                envD.ToName = If(isFIO, GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(nameTo, Padezh.Dative, hasGenitive), StringUtils.GetTextToPadezh(nameTo, Padezh.Dative))
+                                envD.ToName = If(isFIO, GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(nameTo, Padezh.Dative, hasGenitive), GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(nameTo, Padezh.Dative))
                             End If
                         End If
                     Else
@@ -580,7 +580,7 @@ Partial Public Class WorkersPacketRequestForm
                     count += 1
                 Next
 
-                PrintEnvelope.ShowPrintPreview(Me, envelopes)
+                GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.ShowPrintPreview(Me, envelopes)
             End If
 
             Me.Cursor = Cursors.Default
@@ -790,7 +790,7 @@ Partial Public Class WorkersPacketRequestForm
                             .FirstName = worker.firstname,
                             .MiddleName = worker.middlename,
                             .Position = worker.position,
-                            .PositionGenetive = StringUtils.GetTextToPadezh(worker.position, Padezh.Genitive),
+                            .PositionGenetive = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(worker.position, Padezh.Genitive),
                             .FullNameGenetive = GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(sbFullFio.ToString, Padezh.Genitive, Not worker.sex),
                             .FullNameDative = GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(sbFullFio.ToString, Padezh.Dative, Not worker.sex),
                             .Address = address
@@ -815,7 +815,7 @@ Partial Public Class WorkersPacketRequestForm
     End Function
 
     Private Function getProcedureInfo()
-        Return ManagerProcedure.Controllers.ManagerProcedureController.GetManagerProcedureInfo(managerProcId)
+        Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(managerProcId)
     End Function
 
     Private Function getManagerId() As Guid

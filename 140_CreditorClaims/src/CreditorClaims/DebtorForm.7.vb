@@ -109,7 +109,7 @@ Namespace CreditorClaims
                 ' description text.
                 Dim deb = DebtorDeclension.GetNameDeclension(debtor)
                 contactRow.description =
-                    $"Контрагент создан при добавлении супруга должника {DeclensionUtils.GetFullName(deb, Padezh.Id)}"
+                    $"Контрагент создан при добавлении супруга должника {DeclensionUtils.GetFullName(deb, Padezh.Genitive)}"
                 contacts.Contact.AddContactRow(contactRow)
             Next
 
@@ -438,7 +438,7 @@ Namespace CreditorClaims
                 Using unionFrm = New UnionPacketRequestForm(bridge, PathHelper.FormsPath, PacketRequestKind.KO)
                     ' The host gets the dialog as its owner before it is shown. Using disposes the
                     ' form after ShowDialog returns.
-                    spousesPacketBridge.SetOwner(unionFrm)
+                    spousesPacketBridge.SetOwnerWindow(unionFrm)
                     unionFrm.ShowDialog(Me)
                 End Using
             End If

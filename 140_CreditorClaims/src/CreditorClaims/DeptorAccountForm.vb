@@ -153,7 +153,7 @@ Public Class DeptorAccountForm
                 Case AccountTypeEnum.Pledge
                     rbtnMortgageAccount.Checked = True
                     Exit Select
-                ' NONE and any unknown value both show as no purpose.
+                ' Undefined and any unknown value both show as no purpose.
                 Case Else
                     rbtnNotPurposeAccount.Checked = True
             End Select
@@ -402,9 +402,9 @@ Public Class DeptorAccountForm
     End Sub
 
     ''' <summary>
-    ''' Makes this row the only live holder of the given purpose. For example, if A is MAIN and
-    ''' active and B gets MAIN, A becomes NONE and inactive, and B becomes MAIN and active. A
-    ''' previous deposit or mortgage row loses its type but keeps its is_active flag.
+    ''' Makes this row the only live holder of the given purpose. For example, if A is Main and
+    ''' active and B gets Main, A becomes Undefined and inactive, and B becomes Main and active. A
+    ''' previous earnest or pledge row loses its type but keeps its is_active flag.
     ''' </summary>
     Public Sub ApplyAccountType(ByVal account_type As Integer)
         For Each acc As DeptorAccountDS.DeptorAccountRow In _dataSet.DeptorAccount

@@ -54,7 +54,7 @@ Namespace MailRegistryForms
 
             cmbNoReturn.DataSource = New BindingSource(NoReturnTypes, Nothing)
 
-            cmbNoReturn.SelectedValue = CType(_currentRegistryRow.no_return, ReturnOption)
+            cmbNoReturn.SelectedValue = CType(_currentRegistryRow.no_return, PostalMailHelper.ReturnOption)
 
             ' Must follow the selection so the read-only box shows the chosen option's text.
             txtNoReturnReadonly.Text = cmbNoReturn.Text
@@ -101,7 +101,7 @@ Namespace MailRegistryForms
             ' Notice type and no-return views are refreshed only while the registry has no Russian
             ' Post id.
             If _currentRegistryRow.Isrussian_post_idNull OrElse String.IsNullOrEmpty(_currentRegistryRow.russian_post_id) Then
-                Dim mailType As MailCategory = GetSelectedMailType()
+                Dim mailType As PostalMailHelper.MailCategory = GetSelectedMailType()
                 UpdateNoticeTypeView(mailType)
                 UpdateNoReturnView(mailType)
             End If
@@ -336,7 +336,7 @@ Namespace MailRegistryForms
         ''' </summary>
         Private Sub OnSendDateLeave(sender As Object, e As EventArgs) Handles mtbSendDate.TextChanged
             If _currentRegistryRow IsNot Nothing Then
-                If ValidationContext.DateIsValid(mtbSendDate) Then
+                If OBVEVO.Common.Validation.ValidationContext.DateIsValid(mtbSendDate) Then
                     DBCommon.SetDbValue(_currentRegistryRow, "send_date", mtbSendDate.Text)
                     mtbSendDate.BackColor = Color.White
                 Else
@@ -352,6 +352,11 @@ Namespace MailRegistryForms
             If sender.Text = "  .  ." Then
                 BeginInvoke(New MethodInvoker(Sub() PiSoftPosition(sender)))
             End If
+        End Sub
+
+        ''' <summary>Puts the caret at the start of the empty date box.</summary>
+        Private Sub PiSoftPosition(box As MaskedTextBox)
+            box.Select(0, 0)
         End Sub
 
 #End Region
@@ -409,7 +414,7 @@ Namespace MailRegistryForms
 
             ' Without the integration setting the list is empty.
             If Settings.Instance.AIntegrationPEP Then
-                defaultList = PrintEnvelope.GetRegisterTemplateNames()
+                defaultList = GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.GetRegisterTemplateNames()
             End If
 
             Return defaultList
@@ -493,7 +498,7 @@ Namespace MailRegistryForms
         ''' </summary>
         ''' <returns></returns>
         Private Function ValidateInput() As Boolean
-            Dim model As New ValidationContext(tolValidation)
+            Dim model As New OBVEVO.Common.Validation.ValidationContext(tolValidation)
 
             model.ValidateRequired(txtRegistryNumber)
             model.ValidateRequired(txtDocumentName)
@@ -517,7 +522,7 @@ Namespace MailRegistryForms
         End Function
 
         Private Function ValidateRecipientAddresses() As Boolean
-            Dim mailType As MailCategory
+            Dim mailType As PostalMailHelper.MailCategory
             For Each row As MailOutDS.MailOutRow In NotDeletedIncludedMail
                 mailType = GetSelectedMailType()
                 If Not IsEnvelopeAllowed(row, mailType) Then
@@ -575,7 +580,7 @@ Namespace MailRegistryForms
 
                 Else
                     model.MarkError(txtWeightType)
-                    txtWeightType.BackColor = ValidationContext.GetBadValueColor()
+                    txtWeightType.BackColor = OBVEVO.Common.Validation.ValidationContext.GetBadValueColor()
                 End If
             End If
 
@@ -614,19 +619,19 @@ Namespace MailRegistryForms
                 ' SaveRegistry does not throw, so this runs after any save attempt. Mail types
                 ' other than these three send no statistics.
                 Select Case GetSelectedMailType()
-                    Case MailCategory.PremiumOrderedLetter
+                    Case PostalMailHelper.MailCategory.PremiumOrderedLetter
                         ' [UsageStatisticTracker] Premium Ordered letter created/modified
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
                                                                                              Interop.Datamart.DMStatisticSections.
                                                                                                  PremiumOrderedLetter)
-                    Case MailCategory.SimpleParcel
+                    Case PostalMailHelper.MailCategory.SimpleParcel
                         ' [UsageStatisticTracker] Simple parcel created/modified
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
                                                                                              Interop.Datamart.DMStatisticSections.
                                                                                                  SimpleParcel)
-                    Case MailCategory.OrderedParcel
+                    Case PostalMailHelper.MailCategory.OrderedParcel
                         ' [UsageStatisticTracker] Ordered parcel created/modified
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
@@ -649,7 +654,7 @@ Namespace MailRegistryForms
 
                 DBCommon.SetDbValue(_currentRegistryRow, "registry_number", txtRegistryNumber.Text)
                 DBCommon.SetDbValue(_currentRegistryRow, "registry_name", txtDocumentName.Text)
-                If ValidationContext.DateIsValid(mtbSendDate) Then
+                If OBVEVO.Common.Validation.ValidationContext.DateIsValid(mtbSendDate) Then
                     DBCommon.SetDbValue(_currentRegistryRow, "send_date", mtbSendDate.Text)
                 Else
                     _currentRegistryRow.Setsend_dateNull()
@@ -668,7 +673,7 @@ Namespace MailRegistryForms
                 ' The payment type becomes the default for the next registry.
                 Settings.Instance.AMailRegistryTypePayment = _currentRegistryRow.type_payment
 
-                Dim mailType As MailCategory = GetSelectedMailType()
+                Dim mailType As PostalMailHelper.MailCategory = GetSelectedMailType()
                 DBCommon.SetDbValue(_currentRegistryRow, NameOf(_currentRegistryRow.mail_type), CStr(CShort(mailType)), CType(11, DBCommon.DBTypeEnum))
 
                 ' "MULTIPLE" stores a null envelope type and leaves the saved default unchanged.

@@ -1975,3 +1975,8 @@ ALTER TABLE Logs RENAME COLUMN record_id TO id_record;
 -- roles are an employee's in it, no access elsewhere).
 INSERT INTO ProjectGroup (project_group_id, title) VALUES (1, 'Общая рабочая группа');
 SELECT setval(pg_get_serial_sequence('projectgroup', 'project_group_id'), 1);
+
+-- appg2
+-- A mail register's kind of shipment is the number of its category (simple, ordered, first-class
+-- letter, simple or ordered parcel), as the register forms write and read it.
+ALTER TABLE MailRegistry ALTER COLUMN mail_type TYPE smallint USING NULLIF(mail_type, '')::smallint;

@@ -180,7 +180,7 @@ Public Class RequestBankForm
         Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.GetLastMailOutNumber
         Dim LastNumber As String
         Try
-            Dim timeProvider As OBVEVO.Common.ITimeProvider = New OBVEVO.Common.SimpleTimeProvider()
+            Dim timeProvider As OBVEVO.Common.CS.ITimeProvider = New OBVEVO.Common.CS.SimpleTimeProvider()
             LastNumber = New JavaScriptSerializer().Serialize(New With {
                           Key .maxNumber = MailOutBO.GetNextMailNumberSimply(_manProcId) - 1,
                           Key .proccedureMail = MailOutBO.GetCountMail(_manProcId),
@@ -768,7 +768,7 @@ Public Class RequestBankForm
     End Function
 
     Private Function GetmanagerProcedureInfo() As Object
-        Return OBVEVO.Data.ManagerProcedure.Controllers.ManagerProcedureController.GetManagerProcedureInfo(_manProcId)
+        Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(_manProcId)
     End Function
 
     Public Sub OpenFolder(folderPath As String) _

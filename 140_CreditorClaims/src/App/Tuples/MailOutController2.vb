@@ -414,7 +414,7 @@ Public Class MailOutController2
         ' Checked after the loop, so the address warning appears at most once for the whole batch.
         If isCorrectSize Then EnvelopeBuilder.ShowAddressWarning(Nothing)
 
-        PrintEnvelope.ShowPrintPreview(AMAState.MainForm, _data)
+        GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.ShowPrintPreview(AMAState.MainForm, _data)
     End Sub
 
     Protected Overrides Sub DoPrintInventory()
@@ -535,7 +535,7 @@ Public Class MailOutController2
         Else
             Dim countLoop As Integer = rows.Count
             builder.Append("В исходящих №")
-            For Each mail In rows
+            For Each mail As MailOutDS.MailOutRow In rows
                 countLoop -= 1
 
                 ' Numbers are joined by ", ". The last one is followed by a space instead, e.g.
