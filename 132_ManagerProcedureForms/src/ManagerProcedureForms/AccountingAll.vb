@@ -30,21 +30,21 @@ Namespace ManagerProcedureForms
         ''' those lookups.
         ''' </summary>
         Private Shared _columnsInfo As ColumnInfo() = {
-            New ColumnInfo("transaction_date", "Дата", 120, True, True, GridColumnTypes.DateTime, SortDirection.Descending, 0),
+            New ColumnInfo("transaction_date", "Дата", 120, True, True, GridColumnTypes.ShortDate, SortDirection.Descending, 0),
             New ColumnInfo("account_name", "Учётная группа", 200, True, True), _
-            New ColumnInfo("amount", "Расход/Доход", 120, True, True, GridColumnTypes.Number), _
-            New ColumnInfo("balance", "Остаток", 120, True, True, GridColumnTypes.Number), _
+            New ColumnInfo("amount", "Расход/Доход", 120, True, True, GridColumnTypes.Currency), _
+            New ColumnInfo("balance", "Остаток", 120, True, True, GridColumnTypes.Currency), _
             New ColumnInfo("op", "Операция", 150, True, False), _
             New ColumnInfo("_subcategory", "Цель", 150, True, True), _
             New ColumnInfo("payer", "Получатель", 150, True, True), _
-            New ColumnInfo("payment_date", "Дата платежа", 100, True, True, GridColumnTypes.DateTime, SortDirection.Descending, 1), _
+            New ColumnInfo("payment_date", "Дата платежа", 100, True, True, GridColumnTypes.ShortDate, SortDirection.Descending, 1), _
             New ColumnInfo("notes", "Примечание", 200, True, True), _
             New ColumnInfo("docnum", "Номер документа", 150, True, False), _
             New ColumnInfo("doctype", "Тип документа", 150, True, False),
             New ColumnInfo("category", "Источник", 150, True, False), _
             New ColumnInfo("subcategory", "Цель", 100, True, True), _
             New ColumnInfo("date_created", "Дата создания", 150, True, False, SortDirection.Descending, 1),
-            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.CheckBox)}
+            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean)}
 #End Region
 #Region "Properties"
 

@@ -48,14 +48,14 @@ Public Class AccountingIncomeGrid
     ''' them up by name.
     ''' </summary>
     Shared _columns() As ColumnInfo = {
-            New ColumnInfo("transaction_date", "Дата", 120, True, True, GridColumnTypes.DateTime,
+            New ColumnInfo("transaction_date", "Дата", 120, True, True, GridColumnTypes.ShortDate,
                            Xceed.Grid.SortDirection.Descending, 0),
             New ColumnInfo("account_name", "Учётная группа", 200, True, True),
-            New ColumnInfo("amount", "Доход", 120, True, True, GridColumnTypes.NumericRUR),
+            New ColumnInfo("amount", "Доход", 120, True, True, GridColumnTypes.Currency),
             New ColumnInfo("category", "Источник поступления", 200, True, False),
             New ColumnInfo("notes", "Примечание", 200, True, True),
             New ColumnInfo("subcategory", "Подкатегория", 150, True, False),
-            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.CustomType)
+            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean)
         }
 
     Protected Overrides Function GetDefaultGroups() As IList

@@ -24,7 +24,7 @@ Public Class ContactList
     Private Sub New()
         Title = "Все контрагенты"
         IsCreateNewObject = True
-        Columns = New ColumnInfo() {New ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.TextBox, SortDirection.Ascending, 0), _
+        Columns = New ColumnInfo() {New ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.String, SortDirection.Ascending, 0), _
          New ColumnInfo("shortname"), New ColumnInfo("post_index"), New ColumnInfo("region1"), New ColumnInfo("city"), New ColumnInfo("a_address"), _
          New ColumnInfo("inn"), New ColumnInfo("ogrn"), _
          New ColumnInfo("post_index2"), New ColumnInfo("region2"), New ColumnInfo("city2"), New ColumnInfo("a_address2"), _

@@ -42,7 +42,7 @@ Public Class ContactTypeList
         End Select
 
 
-        Columns = New ColumnInfo() {New ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.TextBox, SortDirection.Ascending, 0),
+        Columns = New ColumnInfo() {New ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.String, SortDirection.Ascending, 0),
                                     New ColumnInfo("shortname"),
                                     New ColumnInfo("post_index"),
                                     New ColumnInfo("region1"),

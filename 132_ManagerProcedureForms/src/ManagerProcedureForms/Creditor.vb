@@ -14,20 +14,20 @@ Namespace ManagerProcedureForms
             ' rest are bound by field name with empty captions. The field names have to match the
             ' columns of the Contact table returned by LoadData.
             Me.Columns = New OBVEVO.Common.CS.UI.Grids.ColumnInfo() _
-                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text)}
+                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String)}
         End Sub
 
         Public Overrides Function LoadData() As System.Data.DataTable
@@ -49,20 +49,20 @@ Namespace ManagerProcedureForms
         Public Sub New()
             Me.Title = "Кредиторы"
             Me.Columns = New OBVEVO.Common.CS.UI.Grids.ColumnInfo() _
-                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text)}
+                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String)}
         End Sub
 
         Public Overrides Function LoadData() As System.Data.DataTable
@@ -88,19 +88,19 @@ Namespace ManagerProcedureForms
         Public Sub New()
             Me.Title = "Кредиторы РТК"
             Me.Columns = New OBVEVO.Common.CS.UI.Grids.ColumnInfo() _
-                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text)}
+                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String)}
         End Sub
 
         Public Overrides Function LoadData() As System.Data.DataTable
@@ -142,19 +142,19 @@ Namespace ManagerProcedureForms
         Public Sub New()
             Me.Title = "Кредиторы ТТ"
             Me.Columns = New OBVEVO.Common.CS.UI.Grids.ColumnInfo() _
-                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text)}
+                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String)}
         End Sub
 
         Public Overrides Function LoadData() As System.Data.DataTable
@@ -195,20 +195,20 @@ Namespace ManagerProcedureForms
         Public Sub New()
             Me.Title = "Кредиторы"
             Me.Columns = New OBVEVO.Common.CS.UI.Grids.ColumnInfo() _
-                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text)}
+                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String)}
         End Sub
         ''' <summary>
         ''' Загрузка кредиторов
@@ -345,20 +345,20 @@ Namespace ManagerProcedureForms
             Me.m_ContactType = contType
 
             Columns = New OBVEVO.Common.CS.UI.Grids.ColumnInfo() _
-                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text)}
+                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String)}
 
         End Sub
         Public Overrides Function LoadData() As System.Data.DataTable
@@ -480,8 +480,8 @@ Namespace ManagerProcedureForms
         Public Sub New()
             Me.Title = "Представители по процедуре"
             Me.Columns = New OBVEVO.Common.CS.UI.Grids.ColumnInfo() _
-                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("name", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text)}
+                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("name", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String)}
         End Sub
         Public Overrides Function LoadData() As System.Data.DataTable
             LoadContextIds()
@@ -499,8 +499,8 @@ Namespace ManagerProcedureForms
         Public Sub New()
             Me.Title = "Участники текущего собрания"
             Me.Columns = New OBVEVO.Common.CS.UI.Grids.ColumnInfo() _
-                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("name", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Text)}
+                {New OBVEVO.Common.CS.UI.Grids.ColumnInfo("name", "Наименование", 100, True, True, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                New OBVEVO.Common.CS.UI.Grids.ColumnInfo("address", String.Empty, 100, True, False, OBVEVO.Common.CS.UI.Grids.GridColumnTypes.String)}
         End Sub
         Public Overrides Function LoadData() As System.Data.DataTable
             LoadContextIds()

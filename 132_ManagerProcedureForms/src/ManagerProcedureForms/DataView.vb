@@ -67,7 +67,7 @@ Namespace ManagerProcedureForms
           Xceed.Grid.SortDirection.Ascending), _
         New OBVEVO.Common.CS.UI.Grids.ColumnInfo("account", "Расчетный счет", 230, True, True), _
         New OBVEVO.Common.CS.UI.Grids.ColumnInfo("is_active", "Основной", 50, True, True,
-          OBVEVO.Common.CS.UI.Grids.GridColumnTypes.CheckBox)}
+          OBVEVO.Common.CS.UI.Grids.GridColumnTypes.Boolean)}
     End Sub
     Public Overrides Function LoadData() As System.Data.DataTable
       ' Context ids are loaded before DeptorID is used in the query.

@@ -12,7 +12,7 @@ Public Class DebtorDebtsList
 
     Public Sub New()
         Title = "Дебиторы"
-        Columns = New ColumnInfo() {New ColumnInfo("DebitorName", "Наименование", 100, True, True, GridColumnTypes.TextBox, SortDirection.Ascending, 0), _
+        Columns = New ColumnInfo() {New ColumnInfo("DebitorName", "Наименование", 100, True, True, GridColumnTypes.String, SortDirection.Ascending, 0), _
                                     New ColumnInfo("inn")}
     End Sub
 

@@ -30,7 +30,7 @@ Public Class DebtorList
         End If
 
         Columns = New ColumnInfo() {
-                            New ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.TextBox, SortDirection.Ascending, 0),
+                            New ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.String, SortDirection.Ascending, 0),
                             New ColumnInfo("inn"),
                             New ColumnInfo("ogrn"),
                             New ColumnInfo("a_address"),

@@ -23,17 +23,17 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Only receipt_date and _mail_no are given a sort direction; both sort descending.
         ''' </summary>
-        Private Shared F8StateColumn() As ColumnInfo = {New ColumnInfo("receipt_date", "Получено", 150, True, True, GridColumnTypes.DATE, Xceed.Grid.SortDirection.Descending, 0),
-                                                        New ColumnInfo("send_date", "Отправлено", 100, True, False, GridColumnTypes.DATE),
-                                                        New ColumnInfo("_mail_no", "№", 50, True, True, GridColumnTypes.INTEGER, Xceed.Grid.SortDirection.Descending, 1),
+        Private Shared F8StateColumn() As ColumnInfo = {New ColumnInfo("receipt_date", "Получено", 150, True, True, GridColumnTypes.ShortDate, Xceed.Grid.SortDirection.Descending, 0),
+                                                        New ColumnInfo("send_date", "Отправлено", 100, True, False, GridColumnTypes.ShortDate),
+                                                        New ColumnInfo("_mail_no", "№", 50, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Descending, 1),
                                                         New ColumnInfo("code_mark", "Метка", 30, True, True),
                                                         New ColumnInfo("sender", "От кого", 300, True, True),
                                                         New ColumnInfo("document_name", "Документ", 200, True, True),
                                                         New ColumnInfo("_reply", "Ответ", 200, True, True),
                                                         New ColumnInfo("notes", "Заметки", 100, True, False),
-                                                        New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.BOOLEAN),
-                                                        New ColumnInfo("include_report", "В мерах", 50, True, True, GridColumnTypes.BOOLEAN),
-                                                        New ColumnInfo("include_report_other_data", "В иных сведениях", 50, True, True, GridColumnTypes.BOOLEAN)}
+                                                        New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean),
+                                                        New ColumnInfo("include_report", "В мерах", 50, True, True, GridColumnTypes.Boolean),
+                                                        New ColumnInfo("include_report_other_data", "В иных сведениях", 50, True, True, GridColumnTypes.Boolean)}
 
         Public Sub New()
             MyBase.New

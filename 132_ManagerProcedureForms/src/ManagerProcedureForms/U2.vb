@@ -160,14 +160,14 @@ Public Class ManagersFilter
         Title = "АУ"
         ' Only the surname column has a caption and an ascending sort; the other columns have
         ' empty captions.
-        Columns = {New ColumnInfo("lastname", "Фамилия", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                   New ColumnInfo("firstname", "Имя", 100, True, True, GridColumnTypes.Text), _
-                   New ColumnInfo("middlename", "Отчество", 100, True, True, GridColumnTypes.Text), _
-                   New ColumnInfo("a_index", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                   New ColumnInfo("a_region", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                   New ColumnInfo("a_city", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                   New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                   New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        Columns = {New ColumnInfo("lastname", "Фамилия", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                   New ColumnInfo("firstname", "Имя", 100, True, True, GridColumnTypes.String), _
+                   New ColumnInfo("middlename", "Отчество", 100, True, True, GridColumnTypes.String), _
+                   New ColumnInfo("a_index", String.Empty, 100, True, False, GridColumnTypes.String), _
+                   New ColumnInfo("a_region", String.Empty, 100, True, False, GridColumnTypes.String), _
+                   New ColumnInfo("a_city", String.Empty, 100, True, False, GridColumnTypes.String), _
+                   New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String), _
+                   New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String)}
     End Sub
 
 
@@ -181,17 +181,17 @@ Public Class EnterpriseDebtorsFilter
 
     Public Sub New()
         Title = "Предприятия"
-        Columns = {New ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                    New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                   New ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        Columns = {New ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                    New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String), _
+                   New ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String)}
     End Sub
 
     Public Overrides Function LoadData() As DataTable
@@ -205,17 +205,17 @@ Public Class PhysicalDebtorsFilter
 
     Public Sub New()
         Title = "Гражданин"
-        Columns = {New ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-                   New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                   New ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-                    New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        Columns = {New ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+                   New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String), _
+                   New ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String), _
+                    New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String)}
     End Sub
     Public Overrides Function LoadData() As DataTable
         ' Rows with a NULL category are not listed here; they appear under enterprises.

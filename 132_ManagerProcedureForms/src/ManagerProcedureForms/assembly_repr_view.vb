@@ -106,9 +106,9 @@ Public Class RepresentativesView
 
     Public Overrides ReadOnly Property DefaultColumns() As ColumnInfo()
         Get
-            Return (New ArrayList(New ColumnInfo() {New ColumnInfo("Name", "Имя", 120, True, True, GridColumnTypes.gctText, Xceed.Grid.SortDirection.Ascending, 0),
-                                            New ColumnInfo("PartyName", "Наименование/Ф.И.О. кого представляют", 300, True, True, GridColumnTypes.gctText),
-                                            New ColumnInfo("StatusText", "Статус", 100, True, True, GridColumnTypes.gctText)})).ToArray(GetType(ColumnInfo))
+            Return (New ArrayList(New ColumnInfo() {New ColumnInfo("Name", "Имя", 120, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0),
+                                            New ColumnInfo("PartyName", "Наименование/Ф.И.О. кого представляют", 300, True, True, GridColumnTypes.String),
+                                            New ColumnInfo("StatusText", "Статус", 100, True, True, GridColumnTypes.String)})).ToArray(GetType(ColumnInfo))
         End Get
     End Property
 

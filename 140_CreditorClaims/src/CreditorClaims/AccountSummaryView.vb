@@ -98,7 +98,7 @@ Partial Public Class AccountSummaryView
     ''' </summary>
     Protected Overrides Function GetDefaultColumns() As System.Collections.IList
         Dim lst As New List(Of ColumnInfo) From {
-            New ColumnInfo("transaction_date", "Дата", 105, True, True, GridColumnTypes.DateTime, SortDirection.Descending, 0),
+            New ColumnInfo("transaction_date", "Дата", 105, True, True, GridColumnTypes.ShortDate, SortDirection.Descending, 0),
             New ColumnInfo("_additional_info", "*", 30, True, True, GridColumnTypes.String)
         }
         lst.AddRange(_accountCellsData)
@@ -114,7 +114,7 @@ Partial Public Class AccountSummaryView
         lst.Add(New ColumnInfo("cur_claim_id", "Идентификатор связанного текущего требования", 10, True, False))
         lst.Add(New ColumnInfo("debtor_debt_id", "Идентификатор связанной записи дебиторской задолженности", 10, True, False))
         lst.Add(New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean))
-        lst.Add(New ColumnInfo("date_created", "Дата создания денежной операции", 1, True, False, GridColumnTypes.DateTime, SortDirection.Descending, 1))
+        lst.Add(New ColumnInfo("date_created", "Дата создания денежной операции", 1, True, False, GridColumnTypes.ShortDate, SortDirection.Descending, 1))
 
         Return lst
     End Function
@@ -155,7 +155,7 @@ Partial Public Class AccountSummaryView
         Dim italicFont = New Font(ContentViewGrid.Grid.Font, FontStyle.Italic)
         Dim widthText As Integer = TextRenderer.MeasureText(itemName, italicFont).Width
         Dim columnWidth As Integer = If(widthText > 125, widthText, 125)
-        _accountCellsData.Add(New ColumnInfo(account.account_id.ToString(), itemName, columnWidth, True, True, GridColumnTypes.Money))
+        _accountCellsData.Add(New ColumnInfo(account.account_id.ToString(), itemName, columnWidth, True, True, GridColumnTypes.Currency))
     End Sub
 
     Public Overrides ReadOnly Property GridName() As String

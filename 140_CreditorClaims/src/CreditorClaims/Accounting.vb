@@ -32,8 +32,8 @@ Namespace CreditorClaims
             {
                 New ColumnInfo("transaction_date", "Дата", 120, True, True, , Xceed.Grid.SortDirection.Descending, 0),
                 New ColumnInfo("account_name", "Учётная группа", 200, True, True),
-                New ColumnInfo("amount", "Расход/Доход", 120, True, True, GridColumnTypes.CurrencyColumn),
-                New ColumnInfo("balance", "Остаток", 120, True, True, GridColumnTypes.CurrencyColumn),
+                New ColumnInfo("amount", "Расход/Доход", 120, True, True, GridColumnTypes.Currency),
+                New ColumnInfo("balance", "Остаток", 120, True, True, GridColumnTypes.Currency),
                 New ColumnInfo("op", "Операция", 150, True, False),
                 New ColumnInfo("_subcategory", "Цель", 150, True, True),
                 New ColumnInfo("payer", "Получатель", 150, True, True),
@@ -44,7 +44,7 @@ Namespace CreditorClaims
                 New ColumnInfo("category", "Источник", 150, True, False),
                 New ColumnInfo("subcategory", "Цель", 100, True, True),
                 New ColumnInfo("date_created", "Дата создания", 150, True, False, Xceed.Grid.SortDirection.Descending, 1),
-                New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.ImageLinkedColumn)
+                New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean)
             }
 
         Public ReadOnly Property ContentViewState2() As AccountingAllViewState

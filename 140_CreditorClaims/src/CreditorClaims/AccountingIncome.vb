@@ -28,13 +28,13 @@ Namespace CreditorClaims
             New GroupingInfo("По источнику поступления", "category"), _
             New GroupingInfo("По подкатегории", "subcategory")}
 
-        Private Shared ci() As ColumnInfo = {New ColumnInfo("transaction_date", "Дата", 120, True, True, GridColumnTypes.Date, SortDirection.Descending), _
+        Private Shared ci() As ColumnInfo = {New ColumnInfo("transaction_date", "Дата", 120, True, True, GridColumnTypes.ShortDate, SortDirection.Descending), _
          New ColumnInfo("account_name", "Учётная группа", 200), _
-         New ColumnInfo("amount", "Доход", 120, True, True, GridColumnTypes.Decimal), _
+         New ColumnInfo("amount", "Доход", 120, True, True, GridColumnTypes.Currency), _
          New ColumnInfo("category", "Источник поступления", 200, True, False), _
             New ColumnInfo("notes", "Примечание", 200), _
             New ColumnInfo("subcategory", "Подкатегория", 150, True, False), _
-            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Bool)}
+            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean)}
 
 
         ''' <summary>

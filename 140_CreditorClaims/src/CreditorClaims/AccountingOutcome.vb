@@ -27,13 +27,13 @@ Namespace CreditorClaims
             New GroupingInfo("По виду расходов", "category"), _
             New GroupingInfo("По цели расходов", "subcategory")}
 
-        Private Shared ci() As ColumnInfo = {New ColumnInfo("transaction_date", "Дата", 120, True, True, GridColumnTypes.Date, SortDirection.Descending), _
+        Private Shared ci() As ColumnInfo = {New ColumnInfo("transaction_date", "Дата", 120, True, True, GridColumnTypes.ShortDate, SortDirection.Descending), _
          New ColumnInfo("account_name", "Учётная группа", 200), _
-         New ColumnInfo("amount", "Расход", 120, True, True, GridColumnTypes.Decimal), _
+         New ColumnInfo("amount", "Расход", 120, True, True, GridColumnTypes.Currency), _
          New ColumnInfo("category", "Вид расходов", 200, True, False), _
             New ColumnInfo("notes", "Примечание", 200), _
             New ColumnInfo("subcategory", "Цель расходов", 150, True, False), _
-            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Bool)}
+            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean)}
 
         ''' <summary>
         ''' Same cached state as ContentViewState, typed for this view. The CType throws if state

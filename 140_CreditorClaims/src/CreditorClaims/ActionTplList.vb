@@ -12,7 +12,7 @@ Public Class ActionTemplateGrid
     Private Shared columns() As ColumnInfo = _
   {
     New ColumnInfo("priority", "Приоритет", 80, True, True, Xceed.Grid.SortDirection.Ascending, 0),
-    New ColumnInfo("custom", "Польз.", 70, True, True, GridColumnTypes.CheckBox),
+    New ColumnInfo("custom", "Польз.", 70, True, True, GridColumnTypes.Boolean),
     New ColumnInfo("name", "Наименование", 200, True, True),
     New ColumnInfo("c_date", "Контрольная дата", 200, True, True)
   }

@@ -496,7 +496,7 @@ Partial Public Class ContactEditForm
         End Select
         coll.Add(New ColumnInfo("status", "Статус", 120, True, True))
         ' Completed date sorts descending, newest first.
-        coll.Add(New ColumnInfo("date_complete", "Выполнен", dateWidth, True, True, GridColumnTypes.Default, Xceed.Grid.SortDirection.Descending, 0))
+        coll.Add(New ColumnInfo("date_complete", "Выполнен", dateWidth, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Descending, 0))
 
         Dim st As New USettings.GridSettings("AnalyticsQueries", String.Empty, String.Empty, True)
         Helpers.GridHelper.FillGridSettings(st, coll.ToArray())

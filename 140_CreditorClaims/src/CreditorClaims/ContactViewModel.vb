@@ -40,7 +40,7 @@ Public Class ContactGridConfig
             New ColumnInfo("region1", "Регион", 100),
             New ColumnInfo("a_address", "Адрес", 150),
             New ColumnInfo("fulladdress", "Полный адрес", 150),
-            New ColumnInfo("attach", "Привязан", 70, True, False, GridColumnTypes.Hidden),
+            New ColumnInfo("attach", "Привязан", 70, True, False, GridColumnTypes.Boolean),
             New ColumnInfo("deptorname", "Наименование должника (сокр.)", 150),
             New ColumnInfo("deptorfullname", "Наименование должника (полн.)", 150)
         }

@@ -12,11 +12,11 @@ Public Class CreditorBuildingsView
 
     Private Shared ARegistryCreditorBuildingsColumns() As Grids.ColumnInfo = _
         { _
-            New Grids.ColumnInfo("number_line", "№", 40, True, True, Grids.GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-          New Grids.ColumnInfo("creditor_no", "№ кредитора", 60, True, False, Grids.GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 1), _
+            New Grids.ColumnInfo("number_line", "№", 40, True, True, Grids.GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+          New Grids.ColumnInfo("creditor_no", "№ кредитора", 60, True, False, Grids.GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 1), _
           New Grids.ColumnInfo("name_grid", "Кредитор", 500, True, True), _
-          New Grids.ColumnInfo("_is_hist", "Погашено", 30, True, True, Grids.GridColumnTypes.Symbol), _
-          New Grids.ColumnInfo("date_in", "Дата внесения", 120, True, True, Grids.GridColumnTypes.Date), _
+          New Grids.ColumnInfo("_is_hist", "Погашено", 30, True, True, Grids.GridColumnTypes.Boolean), _
+          New Grids.ColumnInfo("date_in", "Дата внесения", 120, True, True, Grids.GridColumnTypes.ShortDate), _
           New Grids.ColumnInfo("note", "Основание изменения", 150, True, False), _
             New Grids.ColumnInfo("_building_name", "Объект", 200, True, False)
         }

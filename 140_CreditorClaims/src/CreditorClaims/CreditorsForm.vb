@@ -14,20 +14,20 @@ Public Class DeptorCreditorsGrid : Inherits ContactFilterBase
         Me.IsCreateNewObject = True
         Me.Title = "Кредиторы"
         Me.Columns = New Common.CS.UI.Grids.ColumnInfo() _
-        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-            New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+            New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.String)}
 
     End Sub
 
@@ -51,20 +51,20 @@ Public Class CreditorsFullNameGrid : Inherits ContactFilterBase
     Public Sub New()
         Me.Title = "Кредиторы"
         Me.Columns = New Common.CS.UI.Grids.ColumnInfo() _
-        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-            New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+            New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.String)}
     End Sub
 
     Public Overrides Function LoadData() As DataTable
@@ -91,19 +91,19 @@ Public Class RtkCreditorsGrid : Inherits ContactFilterBase
     Public Sub New()
         Me.Title = "Кредиторы РТК"
         Me.Columns = New Common.CS.UI.Grids.ColumnInfo() _
-        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-            New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+            New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.String)}
     End Sub
 
     ''' <summary>
@@ -149,19 +149,19 @@ Public Class TtCreditorsGrid : Inherits ContactFilterBase
     Public Sub New()
         Me.Title = "Кредиторы ТТ"
         Me.Columns = New Common.CS.UI.Grids.ColumnInfo() _
-        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-            New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+            New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.String)}
     End Sub
 
     ''' <summary>
@@ -199,20 +199,20 @@ Public Class ProcedureCreditorsGrid : Inherits ContactFilterBase
     Public Sub New()
         Me.Title = "Кредиторы"
         Me.Columns = New Common.CS.UI.Grids.ColumnInfo() _
-        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-            New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.Text), _
-            New Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+            New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.String), _
+            New Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.String)}
 
     End Sub
 
@@ -313,20 +313,20 @@ Public Class RepresentativeCreditorsGrid : Inherits ContactFilterBase
         Me.Title = "Кредиторы"
         _type = type
         Me.Columns = New Common.CS.UI.Grids.ColumnInfo() _
-        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-         New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.Text), _
-         New Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        {New Common.CS.UI.Grids.ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+         New Common.CS.UI.Grids.ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.String), _
+         New Common.CS.UI.Grids.ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.String)}
     End Sub
 
     Public Overrides Function LoadData() As DataTable
@@ -408,8 +408,8 @@ Public Class ProcedureRepresentativesGrid : Inherits ContactFilterBase
         ' These columns use name and address because the data is an AssemblyRepresentative table,
         ' not a Contact table.
         Me.Columns = New Common.CS.UI.Grids.ColumnInfo() _
-        {New Common.CS.UI.Grids.ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-        New Common.CS.UI.Grids.ColumnInfo("address", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        {New Common.CS.UI.Grids.ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+        New Common.CS.UI.Grids.ColumnInfo("address", String.Empty, 100, True, False, GridColumnTypes.String)}
     End Sub
 
 #Region "Overriden Methods"
@@ -428,8 +428,8 @@ Public Class CurrentAssemblyMembersGrid : Inherits ContactFilterBase
     Public Sub New()
         Me.Title = "Участники текущего собрания"
         Me.Columns = New Common.CS.UI.Grids.ColumnInfo() _
-        {New Common.CS.UI.Grids.ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
-        New Common.CS.UI.Grids.ColumnInfo("address", String.Empty, 100, True, False, GridColumnTypes.Text)}
+        {New Common.CS.UI.Grids.ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
+        New Common.CS.UI.Grids.ColumnInfo("address", String.Empty, 100, True, False, GridColumnTypes.String)}
     End Sub
 
     Public Overrides Function LoadData() As DataTable

@@ -24,10 +24,10 @@ Public Class DebtorsPropertyGrid : Inherits ExtGridControl
         New ColumnInfo("PropNumber", "Номер", 50, True, True, Xceed.Grid.SortDirection.Ascending, 0),
         New ColumnInfo("PropName", "Имущество", 250, True, True),
         New ColumnInfo("PropOwner", "В пользовании", 250, True, True),
-        New ColumnInfo("PropPriceEstimation", "Рыночная стоимость", 120, True, True, GridColumnTypes.Numeric),
+        New ColumnInfo("PropPriceEstimation", "Рыночная стоимость", 120, True, True, GridColumnTypes.Currency),
         New ColumnInfo("PropNote", "Примечание", 200, True, True),
-        New ColumnInfo("PropPricePermanent", "Остаточная стоимость", 120, True, False, GridColumnTypes.Numeric),
-        New ColumnInfo("PropPriceBalance", "Первоначальная стоимость", 120, True, False, GridColumnTypes.Numeric)
+        New ColumnInfo("PropPricePermanent", "Остаточная стоимость", 120, True, False, GridColumnTypes.Currency),
+        New ColumnInfo("PropPriceBalance", "Первоначальная стоимость", 120, True, False, GridColumnTypes.Currency)
     }
 
     Public Sub New()

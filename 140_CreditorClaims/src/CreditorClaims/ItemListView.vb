@@ -30,17 +30,17 @@ Namespace CreditorClaims
             New ColumnInfo("price_permanent", "Остат. стоимость", 120, True, True, GridColumnTypes.Currency), _
             New ColumnInfo("price_estimation", "Рыночная стоимость", 120, True, True, GridColumnTypes.Currency), _
             New ColumnInfo("price_sold", "Цена продажи", 120, True, True, GridColumnTypes.Currency), _
-            New ColumnInfo("date_sold", "Дата продажи", 100, True, False, GridColumnTypes.DateTime), _
-            New ColumnInfo("item_exclude", "Искл. из КМ", 90, True, True, GridColumnTypes.CheckBox), _
-            New ColumnInfo("item_deposit", "Залог", 50, True, True, GridColumnTypes.CheckBox), _
-            New ColumnInfo("is_available", "В наличии", 80, True, True, GridColumnTypes.CheckBox), _
-            New ColumnInfo("is_write_off", "Списано", 70, True, True, GridColumnTypes.CheckBox), _
-            New ColumnInfo("at_balance", "На балансе", 80, True, True, GridColumnTypes.CheckBox), _
-            New ColumnInfo("at_dm_for_bidding", "*", 30, True, True, GridColumnTypes.CheckBox), _
+            New ColumnInfo("date_sold", "Дата продажи", 100, True, False, GridColumnTypes.ShortDate), _
+            New ColumnInfo("item_exclude", "Искл. из КМ", 90, True, True, GridColumnTypes.Boolean), _
+            New ColumnInfo("item_deposit", "Залог", 50, True, True, GridColumnTypes.Boolean), _
+            New ColumnInfo("is_available", "В наличии", 80, True, True, GridColumnTypes.Boolean), _
+            New ColumnInfo("is_write_off", "Списано", 70, True, True, GridColumnTypes.Boolean), _
+            New ColumnInfo("at_balance", "На балансе", 80, True, True, GridColumnTypes.Boolean), _
+            New ColumnInfo("at_dm_for_bidding", "*", 30, True, True, GridColumnTypes.Boolean), _
             New ColumnInfo("g_name", "Группа", 100, True, False), _
-            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.CheckBox), _
-            New ColumnInfo("comment", "Примечание", 250, True, False, GridColumnTypes.Text), _
-            New ColumnInfo("owned_by_mortgagee", "Оставлено за залоговым кредитором", 100, True, True, GridColumnTypes.CheckBox)}
+            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean), _
+            New ColumnInfo("comment", "Примечание", 250, True, False, GridColumnTypes.String), _
+            New ColumnInfo("owned_by_mortgagee", "Оставлено за залоговым кредитором", 100, True, True, GridColumnTypes.Boolean)}
 
 #End Region
 

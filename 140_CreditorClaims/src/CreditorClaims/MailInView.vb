@@ -28,19 +28,19 @@ Public Class MailInView
     ''' code_mark, _mail_no, has_pinned_file and receipt_date.
     ''' </summary>
     Private Shared m_DefaultColumns As ColumnInfo() = _
-                        {New ColumnInfo("receipt_date", "Получено", 150, True, True, GridColumnTypes.Date, _
+                        {New ColumnInfo("receipt_date", "Получено", 150, True, True, GridColumnTypes.ShortDate, _
                                       Xceed.Grid.SortDirection.Descending, 0),
-                         New ColumnInfo("send_date", "Отправлено", 100, True, False, GridColumnTypes.Date),
-                         New ColumnInfo("_mail_no", "№", 50, True, True, GridColumnTypes.Number, _
+                         New ColumnInfo("send_date", "Отправлено", 100, True, False, GridColumnTypes.ShortDate),
+                         New ColumnInfo("_mail_no", "№", 50, True, True, GridColumnTypes.String, _
                                        Xceed.Grid.SortDirection.Descending, 1),
                          New ColumnInfo("code_mark", "Метка", 30, True, True),
                          New ColumnInfo("sender", "От кого", 300, True, True),
                          New ColumnInfo("document_name", "Документ", 200, True, True),
                          New ColumnInfo("_reply", "Ответ", 200, True, True),
                          New ColumnInfo("notes", "Заметки", 100, True, False),
-                         New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Image),
-                         New ColumnInfo("include_report", "В мерах", 50, True, True, GridColumnTypes.Image),
-                         New ColumnInfo("include_report_other_data", "В иных сведениях", 50, True, True, GridColumnTypes.Image)}
+                         New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean),
+                         New ColumnInfo("include_report", "В мерах", 50, True, True, GridColumnTypes.Boolean),
+                         New ColumnInfo("include_report_other_data", "В иных сведениях", 50, True, True, GridColumnTypes.Boolean)}
 
 
     ''' <summary>

@@ -30,9 +30,9 @@ Public Class MailOtherGrid
     Private Shared MyDefaultColumns() As ColumnInfo = { _
             New ColumnInfo("document_name", "Название", 200, True, True), _
             New ColumnInfo("mail_number", "№", 50, True, True), _
-            New ColumnInfo("send_date", "Дата", 100, True, True, GridColumnTypes.Date, SortDirection.Ascending, 0), _
+            New ColumnInfo("send_date", "Дата", 100, True, True, GridColumnTypes.ShortDate, SortDirection.Ascending, 0), _
             New ColumnInfo("notes", "Заметки", 100, True, False), _
-            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Ico)}
+            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean)}
 
     Public Sub New()
         IsShowInstruction = True

@@ -30,17 +30,17 @@ Namespace CreditorClaims
                 MyBase.Title = "Предприятия"
                 MyBase.Analytics.SearchInAnalytics = True
             End If
-            MyBase.Columns = {New ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0),
-    New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text),
-    New ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text),
-    New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text),
-    New ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text),
-    New ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text),
-    New ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text),
-    New ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text),
-    New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text),
-    New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text),
-    New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text)}
+            MyBase.Columns = {New ColumnInfo("name", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0),
+    New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String),
+    New ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String),
+    New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String),
+    New ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String),
+    New ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String),
+    New ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String),
+    New ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String),
+    New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String),
+    New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String),
+    New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String)}
             Field_parent_id = dificationId
             Field_deptor_id = parent_id
             MyBase.IsCreateNewObject = True
@@ -209,21 +209,21 @@ Namespace CreditorClaims
             MyBase.New()
             MyBase.Title = "Все контрагенты"
             MyBase.IsCreateNewObject = True
-            MyBase.Columns = {New ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0),
-            New ColumnInfo("shortname", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.Text)}
+            MyBase.Columns = {New ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0),
+            New ColumnInfo("shortname", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.String)}
         End Sub
 
         Public Sub New(ByVal cal_group_title As DBCommon.ContactType)
@@ -329,8 +329,8 @@ Namespace CreditorClaims
 
             MyBase.Title = "Дебиторы"
 
-            MyBase.Columns = {New ColumnInfo("DebitorName", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0),
-                               New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text)
+            MyBase.Columns = {New ColumnInfo("DebitorName", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0),
+                               New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String)
                          }
         End Sub
 
@@ -370,21 +370,21 @@ Namespace CreditorClaims
                     MyBase.Analytics.SearchInAnalytics = True
             End Select
 
-            MyBase.Columns = {New ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0),
-            New ColumnInfo("shortname", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.Text),
-            New ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.Text)}
+            MyBase.Columns = {New ColumnInfo("ContactFullName", "Наименование", 100, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0),
+            New ColumnInfo("shortname", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("post_index", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("region1", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("city", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("a_address", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("inn", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("ogrn", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("a_address2", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("lastname", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("firstname", String.Empty, 100, True, False, GridColumnTypes.String),
+            New ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.String)}
         End Sub
 
         Public Overrides Function LoadData() As DataTable

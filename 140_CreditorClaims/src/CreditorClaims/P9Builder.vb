@@ -80,7 +80,7 @@ Namespace CreditorClaims
             Me.Columns = New ColumnInfo() { _
                     New ColumnInfo("bank_fullname", "Банк", 350, True, True, , SortDirection.Ascending), _
                     New ColumnInfo("account", "Расчетный счет", 230, True, True), _
-                    New ColumnInfo("is_active", "Основной", 50, True, True, GridColumnTypes.gtCheckBox)}
+                    New ColumnInfo("is_active", "Основной", 50, True, True, GridColumnTypes.Boolean)}
         End Sub
 
         Public Overrides Function LoadData() As DataTable

@@ -15,7 +15,7 @@ Public Class ProcedureTemplateGrid
                             New ColumnInfo() { _
                                             New ColumnInfo("readablename", "Процедура", 100, True, True), _
                                             New ColumnInfo("shortname", "Процедура (кратк.)", 120, True, True), _
-                                            New ColumnInfo("custom", "Польз.", 70, True, True, GridColumnTypes.CheckBox), _
+                                            New ColumnInfo("custom", "Польз.", 70, True, True, GridColumnTypes.Boolean), _
                                             New ColumnInfo("parent_name", "Тип", 150, True, True)}
 
     Public Overrides Property Controller() As IController

@@ -18,21 +18,21 @@ Public Class RegistryClaimCurContentView
     ''' matches on it. Column keys are also looked up by name in LoadInterface.
     ''' </summary>
     Private Shared columns() As ColumnInfo = {
-        New ColumnInfo("number_line", "№", 40, True, True, GridColumnTypes.TextColumn),
+        New ColumnInfo("number_line", "№", 40, True, True, GridColumnTypes.String),
         New ColumnInfo("_name", "Кредитор", 200, True, True),
-        New ColumnInfo(2, "_inn", "ИНН", 200, True, False, GridColumnTypes.TextColumn),
+        New ColumnInfo(2, "_inn", "ИНН", 200, True, False, GridColumnTypes.String),
         New ColumnInfo(3, "_ogrn", "ОГРН(ИП)", 200, True, False),
         New ColumnInfo(4, "_bank_details", "Банковские реквизиты", 200, True, False),
         New ColumnInfo("commitment", "Назначение", 200, True, True),
-        New ColumnInfo("claim_sum", "Размер, руб.", 150, True, True, GridColumnTypes.NumberColumn),
-        New ColumnInfo("_confirmed_sum_paid", "Погашено, руб.", 100, True, False, GridColumnTypes.NumberColumn),
-        New ColumnInfo("_confirmed_paid_percent", "Погашено, %", 60, True, False, GridColumnTypes.NumberColumn),
-        New ColumnInfo("claim_date", "Дата возникновения", 120, True, True, GridColumnTypes.DateColumn),
-        New ColumnInfo("_additional_info", "*", 30, True, True, GridColumnTypes.TextColumn),
+        New ColumnInfo("claim_sum", "Размер, руб.", 150, True, True, GridColumnTypes.Currency),
+        New ColumnInfo("_confirmed_sum_paid", "Погашено, руб.", 100, True, False, GridColumnTypes.Currency),
+        New ColumnInfo("_confirmed_paid_percent", "Погашено, %", 60, True, False, GridColumnTypes.Currency),
+        New ColumnInfo("claim_date", "Дата возникновения", 120, True, True, GridColumnTypes.ShortDate),
+        New ColumnInfo("_additional_info", "*", 30, True, True, GridColumnTypes.String),
         New ColumnInfo("_queueString", "Очередь реестра", 200, True, False),
-        New ColumnInfo("_last_payment_date", "Дата последнего погашения", 120, True, True, GridColumnTypes.DateColumn),
-        New ColumnInfo("_confirmed_sum_rest", "Не погашено, руб.", 90, True, False, GridColumnTypes.NumberColumn),
-        New ColumnInfo("_confirmed_rest_percent", "Не погашено, %", 110, True, False, GridColumnTypes.NumberColumn),
+        New ColumnInfo("_last_payment_date", "Дата последнего погашения", 120, True, True, GridColumnTypes.ShortDate),
+        New ColumnInfo("_confirmed_sum_rest", "Не погашено, руб.", 90, True, False, GridColumnTypes.Currency),
+        New ColumnInfo("_confirmed_rest_percent", "Не погашено, %", 110, True, False, GridColumnTypes.Currency),
         New ColumnInfo("claim", "Основание", 150, True, True)
         }
 

@@ -23,31 +23,31 @@ Public Class RegistryClaimView
     ''' </summary>
     Private Shared _ColumnsClaim As OBVEVO.Common.CS.UI.Grids.ColumnInfo() = _
   New OBVEVO.Common.CS.UI.Grids.ColumnInfo() { _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("number_line", "№", 40, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("number_line", "№", 40, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0), _
     New OBVEVO.Common.CS.UI.Grids.ColumnInfo("claim_no", "№ требования", 50, True, False), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_have_group_id", "Совместное", 40, True, False, GridColumnTypes.CheckBox), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_have_group_id", "Совместное", 40, True, False, GridColumnTypes.Boolean), _
     New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_name", "Кредитор", 200, True, True), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo(4, "_inn", "ИНН", 200, True, False, GridColumnTypes.Text), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo(4, "_inn", "ИНН", 200, True, False, GridColumnTypes.String), _
     New OBVEVO.Common.CS.UI.Grids.ColumnInfo(5, "_ogrn", "ОГРН(ИП)", 200, True, False), _
     New OBVEVO.Common.CS.UI.Grids.ColumnInfo(6, "_bank_details", "Банковские реквизиты", 200, True, False), _
     New OBVEVO.Common.CS.UI.Grids.ColumnInfo("commitment", "Назначение", 150, True, True), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("claim_sum", "Размер, руб.", 150, True, True, GridColumnTypes.Number), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("include", "Вкл", 30, True, False, GridColumnTypes.CheckBox), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("date_in", "Дата включения", 120, True, True, GridColumnTypes.Date), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("__exclude", "Иск.", 30, True, False, GridColumnTypes.CheckBox), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("exclude_date", "Дата исключения", 120, True, False, GridColumnTypes.Date), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("claim_sum", "Размер, руб.", 150, True, True, GridColumnTypes.Currency), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("include", "Вкл", 30, True, False, GridColumnTypes.Boolean), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("date_in", "Дата включения", 120, True, True, GridColumnTypes.ShortDate), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("__exclude", "Иск.", 30, True, False, GridColumnTypes.Boolean), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("exclude_date", "Дата исключения", 120, True, False, GridColumnTypes.ShortDate), _
     New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_creditor_no", "№ кредитора", 50, True, False), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_confirmed_sum_paid", "Погашено, руб.", 100, True, False, GridColumnTypes.Number), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_confirmed_paid_percent", "Погашено, %", 110, True, False, GridColumnTypes.Number), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_confirmed_sum_rest", "Не погашено, руб.", 90, True, False, GridColumnTypes.Number), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_confirmed_rest_percent", "Не погашено, %", 110, True, False, GridColumnTypes.Number), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("claim_date", "Дата возникновения", 80, True, False, GridColumnTypes.Date), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("receipt_date", "Дата получения", 80, True, False, GridColumnTypes.Date), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_confirmed_sum_paid", "Погашено, руб.", 100, True, False, GridColumnTypes.Currency), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_confirmed_paid_percent", "Погашено, %", 110, True, False, GridColumnTypes.Currency), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_confirmed_sum_rest", "Не погашено, руб.", 90, True, False, GridColumnTypes.Currency), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_confirmed_rest_percent", "Не погашено, %", 110, True, False, GridColumnTypes.Currency), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("claim_date", "Дата возникновения", 80, True, False, GridColumnTypes.ShortDate), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo("receipt_date", "Дата получения", 80, True, False, GridColumnTypes.ShortDate), _
     New OBVEVO.Common.CS.UI.Grids.ColumnInfo("note", "Отметки", 150, True, False), _
     New OBVEVO.Common.CS.UI.Grids.ColumnInfo("comment", "Примечание", 200, True, False), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo(22, "about_receiving", "Получение", 70, True, True, GridColumnTypes.Text), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo(23, "_review_sent", "В суд", 70, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 23), _
-    New OBVEVO.Common.CS.UI.Grids.ColumnInfo(24, "about_inclusion", "Включение", 70, True, True, GridColumnTypes.Text), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo(22, "about_receiving", "Получение", 70, True, True, GridColumnTypes.String), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo(23, "_review_sent", "В суд", 70, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 23), _
+    New OBVEVO.Common.CS.UI.Grids.ColumnInfo(24, "about_inclusion", "Включение", 70, True, True, GridColumnTypes.String), _
     New OBVEVO.Common.CS.UI.Grids.ColumnInfo("_queueString", "Очередь реестра", 200, True, False)}
 
     Private Shared _Groups As OBVEVO.Common.CS.UI.Grids.GroupingInfo() = _

@@ -27,15 +27,15 @@ Partial Public Class RegistryCreditorContentView
     ''' <remarks></remarks>
     Private Shared defaultColumnsList() As ColumnInfo = New ColumnInfo() _
     {
-        New ColumnInfo("number_line", "№", 40, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 0),
-        New ColumnInfo("creditor_no", "№ кредитора", 50, True, False, GridColumnTypes.Text, Xceed.Grid.SortDirection.Ascending, 1),
+        New ColumnInfo("number_line", "№", 40, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 0),
+        New ColumnInfo("creditor_no", "№ кредитора", 50, True, False, GridColumnTypes.String, Xceed.Grid.SortDirection.Ascending, 1),
         New ColumnInfo("name_grid", "Кредитор", 500, True, True),
-        New ColumnInfo("_claim_sum", "Размер, руб.", 150, True, True, GridColumnTypes.Money),
-        New ColumnInfo("date_in", "Дата внесения", 120, True, True, GridColumnTypes.Date),
-        New ColumnInfo("_confirmed_sum_paid", "Погашено, руб.", 90, True, False, GridColumnTypes.Money),
-        New ColumnInfo("_confirmed_paid_percent", "Погашено, %", 60, True, False, GridColumnTypes.Money),
-        New ColumnInfo("_confirmed_sum_rest", "Не погашено, руб.", 90, True, False, GridColumnTypes.Money),
-        New ColumnInfo("_confirmed_rest_percent", "Не погашено, %", 110, True, False, GridColumnTypes.Money),
+        New ColumnInfo("_claim_sum", "Размер, руб.", 150, True, True, GridColumnTypes.Currency),
+        New ColumnInfo("date_in", "Дата внесения", 120, True, True, GridColumnTypes.ShortDate),
+        New ColumnInfo("_confirmed_sum_paid", "Погашено, руб.", 90, True, False, GridColumnTypes.Currency),
+        New ColumnInfo("_confirmed_paid_percent", "Погашено, %", 60, True, False, GridColumnTypes.Currency),
+        New ColumnInfo("_confirmed_sum_rest", "Не погашено, руб.", 90, True, False, GridColumnTypes.Currency),
+        New ColumnInfo("_confirmed_rest_percent", "Не погашено, %", 110, True, False, GridColumnTypes.Currency),
         New ColumnInfo("note", "Отметки", 150, True, False),
         New ColumnInfo("_queueString", "Очередь реестра", 400, True, False),
         New ColumnInfo("_inn", "ИНН", 100, True, False)

@@ -20,14 +20,14 @@ Public Class RegistryCreditorCurView
     ''' view state.
     ''' </summary>
     Private Shared ReadOnly _defaultColumns As ColumnInfo() = {
-        New ColumnInfo("number_line", "№", 40, True, True, GridColumnTypes.NotDefined, SortDirection.Ascending, 0),
+        New ColumnInfo("number_line", "№", 40, True, True, GridColumnTypes.String, SortDirection.Ascending, 0),
         New ColumnInfo("_name", "Кредитор", 500, True, True),
-        New ColumnInfo("_claim_sum", "Размер, руб.", 150, True, True, GridColumnTypes.Number),
-        New ColumnInfo("confirmed_paid_sum", "Погашено, руб.", 100, True, False, GridColumnTypes.Number),
-        New ColumnInfo("confirmed_paid_percents", "Погашено, %", 60, True, False, GridColumnTypes.Number),
+        New ColumnInfo("_claim_sum", "Размер, руб.", 150, True, True, GridColumnTypes.Currency),
+        New ColumnInfo("confirmed_paid_sum", "Погашено, руб.", 100, True, False, GridColumnTypes.Currency),
+        New ColumnInfo("confirmed_paid_percents", "Погашено, %", 60, True, False, GridColumnTypes.Currency),
         New ColumnInfo("_queueString", "Очередь реестра", 100, True, False),
-        New ColumnInfo("confirmed_rest_sum", "Не погашено, руб.", 100, True, False, GridColumnTypes.Number),
-        New ColumnInfo("confirmed_rest_percents", "Не погашено, %", 110, True, False, GridColumnTypes.Number),
+        New ColumnInfo("confirmed_rest_sum", "Не погашено, руб.", 100, True, False, GridColumnTypes.Currency),
+        New ColumnInfo("confirmed_rest_percents", "Не погашено, %", 110, True, False, GridColumnTypes.Currency),
         New ColumnInfo("_inn", "ИНН", 100, True, False)
     }
 

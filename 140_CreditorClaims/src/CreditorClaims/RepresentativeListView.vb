@@ -105,9 +105,9 @@ Namespace CreditorClaims
             Get
                 Dim defaultColumnList As New ArrayList
                 ' The Name column is the only one with a default sort: ascending, at position 0.
-                defaultColumnList.Add(New ColumnInfo("Name", "Имя", 120, True, True, GridColumnTypes.Text, SortDirection.Ascending, 0))
-                defaultColumnList.Add(New ColumnInfo("PartyName", "Наименование/Ф.И.О. кого представляют", 300, True, True, GridColumnTypes.Text))
-                defaultColumnList.Add(New ColumnInfo("StatusText", "Статус", 100, True, True, GridColumnTypes.Text))
+                defaultColumnList.Add(New ColumnInfo("Name", "Имя", 120, True, True, GridColumnTypes.String, SortDirection.Ascending, 0))
+                defaultColumnList.Add(New ColumnInfo("PartyName", "Наименование/Ф.И.О. кого представляют", 300, True, True, GridColumnTypes.String))
+                defaultColumnList.Add(New ColumnInfo("StatusText", "Статус", 100, True, True, GridColumnTypes.String))
                 Return CType(defaultColumnList.ToArray(GetType(ColumnInfo)), ColumnInfo())
             End Get
         End Property

@@ -25,10 +25,10 @@ Public Class MailAgreementContentView
          New ColumnInfo("contact_name", "Контрагент", 200, True, True),
          New ColumnInfo("document_name", "Предмет", 300, True, True),
          New ColumnInfo("mail_number", "№", 50, True, True, Xceed.Grid.SortDirection.Ascending, 1),
-         New ColumnInfo("send_date", "Дата", 100, True, True, GridColumnTypes.Date, Xceed.Grid.SortDirection.Ascending, 0),
+         New ColumnInfo("send_date", "Дата", 100, True, True, GridColumnTypes.ShortDate, Xceed.Grid.SortDirection.Ascending, 0),
          New ColumnInfo("notes", "Заметки", 100, True, False),
-         New ColumnInfo("summ", "Сумма договора", 140, True, False, GridColumnTypes.Number),
-         New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Image)
+         New ColumnInfo("summ", "Сумма договора", 140, True, False, GridColumnTypes.Currency),
+         New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean)
      }
 
     ''' <summary>

@@ -26,22 +26,22 @@ Public Class MailOutContentView
     ''' the second.
     ''' </summary>
     Private Shared DefaultColumnsList() As ColumnInfo = New ColumnInfo() {
-            New ColumnInfo("send_date", "Отправлено", 100, True, True, GridColumnTypes.Date, Xceed.Grid.SortDirection.Descending, 0),
-            New ColumnInfo("receipt_date", "Получено", 100, True, False, GridColumnTypes.Date),
-            New ColumnInfo("_mail_no", "№", 50, True, True, GridColumnTypes.Text, Xceed.Grid.SortDirection.Descending, 1),
+            New ColumnInfo("send_date", "Отправлено", 100, True, True, GridColumnTypes.ShortDate, Xceed.Grid.SortDirection.Descending, 0),
+            New ColumnInfo("receipt_date", "Получено", 100, True, False, GridColumnTypes.ShortDate),
+            New ColumnInfo("_mail_no", "№", 50, True, True, GridColumnTypes.String, Xceed.Grid.SortDirection.Descending, 1),
             New ColumnInfo("sender", "Кому", 300, True, True),
             New ColumnInfo("document_name", "Документ", 200, True, True),
             New ColumnInfo("sender_address", "Адрес доставки", 100, True, False),
-            New ColumnInfo("is_return", "Возврат", 75, True, False, GridColumnTypes.Image),
+            New ColumnInfo("is_return", "Возврат", 75, True, False, GridColumnTypes.Boolean),
             New ColumnInfo("_status", "Состояние", 100, True, True),
             New ColumnInfo("post_track_number", "ШПИ", 100, True, False),
-            New ColumnInfo("declared_amount", "Объявленная ценность, руб", 100, True, False, GridColumnTypes.Number),
+            New ColumnInfo("declared_amount", "Объявленная ценность, руб", 100, True, False, GridColumnTypes.Currency),
             New ColumnInfo("_reply", "Ответ", 100, True, True),
             New ColumnInfo("notes", "Заметки", 100, True, False),
-            New ColumnInfo("_include_in_registry", "В реестре", 75, True, True, GridColumnTypes.Image),
-            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Image),
-            New ColumnInfo("include_report", "В мерах", 50, True, True, GridColumnTypes.Image),
-            New ColumnInfo("include_report_other_data", "В иных сведениях", 50, True, True, GridColumnTypes.Image)
+            New ColumnInfo("_include_in_registry", "В реестре", 75, True, True, GridColumnTypes.Boolean),
+            New ColumnInfo("has_pinned_file", "Файл", 50, True, True, GridColumnTypes.Boolean),
+            New ColumnInfo("include_report", "В мерах", 50, True, True, GridColumnTypes.Boolean),
+            New ColumnInfo("include_report_other_data", "В иных сведениях", 50, True, True, GridColumnTypes.Boolean)
         }
 
 #End Region

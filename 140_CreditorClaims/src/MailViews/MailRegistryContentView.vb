@@ -40,11 +40,11 @@ Public Class MailRegistryContentView
     }
 
     Private Shared DefaultColumnsList() As ColumnInfo = New ColumnInfo() {
-            New ColumnInfo("send_date", "Отправлено", 150, True, True, GridColumnTypes.[Date], Xceed.Grid.SortDirection.Ascending, 0),
+            New ColumnInfo("send_date", "Отправлено", 150, True, True, GridColumnTypes.ShortDate, Xceed.Grid.SortDirection.Ascending, 0),
              New ColumnInfo("registry_number", "№", 50, True, True, Xceed.Grid.SortDirection.Ascending, 1),
              New ColumnInfo("registry_name", "Документ", 300, True, True),
              New ColumnInfo("mail_count", "Отправлений", 200, True, True),
-             New ColumnInfo("russian_post_batch_amount", "Сумма, руб.", 200, True, True, GridColumnTypes.Number),
+             New ColumnInfo("russian_post_batch_amount", "Сумма, руб.", 200, True, True, GridColumnTypes.Currency),
              New ColumnInfo("notes", "Заметки", 100, True, False)
          }
 
