@@ -5,6 +5,7 @@ Imports GARTARO.Domain
 Imports GARTARO.Data.CS.AttachedFile
 Imports GARTARO.Data.CS.BankruptcyEstate.SelectionCollateralProperty
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports GARTARO.Data.CS.DebitorDebt.Forms
 Imports GARTARO.Data.CS.ItemListCreditorClaim.Controllers
 Imports OBVEVO.Common

@@ -10,6 +10,7 @@ Imports OBVEVO.RecipientsSerialization
 Imports OBVEVO.Analytics
 Imports GARTARO.Common.CS.AppCommands
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports GARTARO.Data.CS
 Imports GARTARO.Data.CS.ProcedureContinueReason
 Imports GARTARO.Domain

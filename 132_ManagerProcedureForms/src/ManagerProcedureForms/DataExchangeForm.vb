@@ -2,6 +2,7 @@ Imports System.ComponentModel
 Imports System.Web.Script.Serialization
 Imports GARTARO.Domain
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports Interop.Instruction
 Imports OBVEVO.Analytics
 Imports OBVEVO.Analytics.GoogleCalendarAPI

@@ -1,6 +1,7 @@
 Imports gartaro.datamart
 Imports GARTARO.Domain
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports Newtonsoft.Json
 Imports log4net
 Imports OBVEVO.Common

@@ -11,6 +11,7 @@ Imports Interop.Instruction
 Imports log4net
 Imports OBVEVO.Analytics
 Imports OBVEVO.Common
+Imports Common = OBVEVO.Common.Common
 Imports OBVEVO.Common.CS.Sys
 Imports OBVEVO.Data
 Imports OBVEVO.Data.DBCommon

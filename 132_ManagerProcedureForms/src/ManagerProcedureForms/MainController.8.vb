@@ -9,6 +9,7 @@ Imports GARTARO.PacketRequest.Forms
 Imports valvinia.[mod].rmyf.binded
 Imports valvinia.[mod].rosa.binded
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports log4net
 Imports OBVEVO.Analytics
 Imports OBVEVO.Common

@@ -3,6 +3,7 @@ Imports System.Reflection
 Imports OBVEVO.Data
 Imports OBVEVO.UIBase
 Imports OBVEVO.Common
+Imports Common = OBVEVO.Common.Common
 Imports GARTARO.UserPermission
 Imports OBVEVO.Interop
 Imports Interop.Datamart

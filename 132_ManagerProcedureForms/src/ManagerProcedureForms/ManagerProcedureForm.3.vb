@@ -4,6 +4,7 @@ Imports GARTARO.Data.CS.UserPermission
 Imports GARTARO.Domain
 Imports GARTARO.Subsidiary
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports Newtonsoft.Json
 Imports OBVEVO.Common
 Imports OBVEVO.Common.Validation

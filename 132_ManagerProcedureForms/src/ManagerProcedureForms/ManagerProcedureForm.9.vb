@@ -16,6 +16,7 @@ Imports GARTARO.UserPermission
 Imports GARTARO.Data.CS.UserPermission
 Imports GARTARO.Data.CS.UserPermission.Forms
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 
 Imports Newtonsoft.Json
 

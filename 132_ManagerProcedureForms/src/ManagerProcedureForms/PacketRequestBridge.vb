@@ -19,6 +19,7 @@ Imports GARTARO.PacketRequest.Core.Interfaces
 Imports GARTARO.PacketRequest.Factory
 Imports GARTARO.PacketRequest.Forms.Interfaces
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports Interop.Instruction
 Imports Interop.Mimelio
 Imports log4net

@@ -13,6 +13,7 @@ Imports GARTARO.NameDeclension.Core
 Imports GARTARO.UserPermission
 Imports App.Analytics.History
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports log4net
 Imports Newtonsoft.Json
 Imports OBVEVO.Analytics

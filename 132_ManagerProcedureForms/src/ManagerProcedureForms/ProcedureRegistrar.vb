@@ -4,6 +4,7 @@ Imports GARTARO.Data.CS.ProcedureRegister
 Imports GARTARO.Data.CS.ProcedureRegister.Model
 Imports GARTARO.Domain
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
 Imports OBVEVO.Data

@@ -7,6 +7,7 @@ Imports GARTARO.Domain
 Imports GARTARO.UserPermission
 Imports Docum.Controllers
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports log4net
 Imports OBVEVO.Analytics
 Imports OBVEVO.Common

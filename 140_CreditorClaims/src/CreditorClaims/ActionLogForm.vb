@@ -5,6 +5,7 @@ Imports GARTARO.Data.CS.Documents.ExportExcel.Model.ActionLogExcel
 Imports GARTARO.Data.CS.UserActionLog.BO
 Imports GARTARO.Data.CS.UserActionLog.Controllers
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports OBVEVO.Common
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO

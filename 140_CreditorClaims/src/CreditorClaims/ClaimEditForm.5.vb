@@ -5,6 +5,7 @@ Imports GARTARO.Domain
 Imports GARTARO.Common.CS
 Imports GARTARO.UserPermission
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports log4net
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO

@@ -4,6 +4,7 @@ Imports GARTARO.Common.CS
 Imports GARTARO.Domain
 Imports GARTARO.UserPermission
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports OBVEVO.Analytics
 Imports OBVEVO.Common
 Imports OBVEVO.Common.Validation

@@ -4,6 +4,7 @@ Imports GARTARO.Domain
 Imports GARTARO.Subsidiary
 Imports GARTARO.Subsidiary.Forms.Models
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports log4net
 Imports Newtonsoft.Json
 Imports OBVEVO.Common

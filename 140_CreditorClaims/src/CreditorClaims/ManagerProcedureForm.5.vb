@@ -5,6 +5,7 @@ Imports GARTARO.MoveProcedure.RItoUD.BO
 Imports GARTARO.Subsidiary
 Imports GARTARO.UserPermission
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports log4net
 Imports OBVEVO.Common
 Imports OBVEVO.Data

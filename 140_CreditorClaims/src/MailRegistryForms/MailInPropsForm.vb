@@ -16,6 +16,7 @@ Imports App.Tuples
 Imports App.Payments
 Imports App.Interop
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 
 Namespace MailRegistryForms
 ''' <summary>

@@ -6,6 +6,7 @@ Imports GARTARO.Domain
 Imports GARTARO.UserPermission
 Imports CreditorClaims
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports log4net
 Imports OBVEVO.Analytics
 Imports OBVEVO.Analytics.RussianPost.Models

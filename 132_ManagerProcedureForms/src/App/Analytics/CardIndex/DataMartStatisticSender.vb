@@ -25,7 +25,7 @@ Namespace App.Analytics.CardIndex
         End Sub
 
         Public Shared Sub SendStatisticBySection(section As String)
-            Dim statisticSection As Interop.Datamart.DMStatisticSections
+            Dim statisticSection As Global.Interop.Datamart.DMStatisticSections
             ' Unknown section names are ignored. TryParse also accepts numeric strings such as
             ' "504".
             If [Enum].TryParse(section, statisticSection) Then
