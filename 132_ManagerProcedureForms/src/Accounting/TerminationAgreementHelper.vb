@@ -53,7 +53,7 @@ Friend Class TerminationAgreementHelper
             frm.ShowDialog(owner)
             ' Cancelling returns Nothing, and statistics are sent only on OK.
             If (frm.DialogResult = DialogResult.OK) Then
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.TerminateContractAgreement, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SaveTerminationAgreement, Nothing)
                 Return frm.GetTerminationAgreementModel
             End If
 

@@ -250,9 +250,9 @@ Namespace BackgroundTasks
 
             With CType(AMABaseController.Instance, MainController)
                 If operationType = 1 Then
-                    .DoSendStatisticToDatamart(DMStatisticSections.PrintClosingBnyLOt, Nothing)
+                    .DoSendStatisticToDatamart(DMStatisticSections.Generating_requests_to_bank_for_requesting_information_and_closure_accounts, Nothing)
                 Else
-                    .DoSendStatisticToDatamart(DMStatisticSections.PrintInfoBnyLot, Nothing)
+                    .DoSendStatisticToDatamart(DMStatisticSections.Generating_requests_to_bank_for_requesting_information, Nothing)
                 End If
             End With
 
@@ -354,9 +354,9 @@ Namespace BackgroundTasks
                 BackgroundWorkerGenerationNotice.RunWorkerAsync(bankCardNum)
                 With CType(AMABaseController.Instance, MainController)
                     If operationType = 1 Then
-                        .DoSendStatisticToDatamart(DMStatisticSections.PrintClosingBnyDock, Nothing)
+                        .DoSendStatisticToDatamart(DMStatisticSections.Generate_requests_to_bank_and_close_accounts, Nothing)
                     Else
-                        .DoSendStatisticToDatamart(DMStatisticSections.PrintInfoBnyDock, Nothing)
+                        .DoSendStatisticToDatamart(DMStatisticSections.Generating_requests_to_bank_and_save, Nothing)
                     End If
                 End With
             End If
@@ -694,7 +694,7 @@ Namespace BackgroundTasks
         Private Sub SendStatisticAfterPrintReports()
             With CType(AMABaseController.Instance, MainController)
 
-                .DoSendStatisticToDatamart(DMStatisticSections.PrintAddressIntoFile, Nothing)
+                .DoSendStatisticToDatamart(DMStatisticSections.Generation_of_05_17_05_18_forms_for_competition_creditors, Nothing)
             End With
         End Sub
 
@@ -926,7 +926,7 @@ Namespace BackgroundTasks
         Public Sub OnAddManagerSign() Implements IExternalPacketRequestBank.OnAddManagerSign
             With CType(AMABaseController.Instance, MainController)
 
-                .DoSendStatisticToDatamart(DMStatisticSections.AddManagerSign, Nothing)
+                .DoSendStatisticToDatamart(DMStatisticSections.PacketRequestBanksAddManagerSign, Nothing)
 
             End With
         End Sub

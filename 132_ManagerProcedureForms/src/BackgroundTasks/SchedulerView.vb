@@ -280,7 +280,7 @@ Namespace BackgroundTasks
                     Dim anal = New OBVEVO.Analytics.GoogleAnalytics
                     Dim ga_action As String = "Click"
                     anal.SendAction(GA_CATEGORY, ga_action, GA_ACTION_ATTACH)
-                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK72)
+                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GoogleCalendarAttach)
                 Catch ex As Exception
                     Logger.ErrorFormat("Ошибка при синхронизации GA: {0}", ex)
                 End Try
@@ -475,7 +475,7 @@ Namespace BackgroundTasks
 
                 ' Runs for every type, after the action update for Type 1.
                 BO.AppointmentBO.UpdateAppointment(appointment)
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK146)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.EditAppointment)
             Catch ex As Exception
                 Throw New BOException("Ошибка при обновлении данных по мероприятию", ex)
             End Try
@@ -547,7 +547,7 @@ Namespace BackgroundTasks
                                                         .Address = obj.Address}
 
                 BO.AppointmentBO.CreateAppointment(appointment)
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK14)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateAppointment)
             Catch ex As Exception
                 Throw New BOException("Ошибка при обновлении данных по мероприятию", ex)
             End Try
@@ -636,7 +636,7 @@ Namespace BackgroundTasks
         ''' </summary>
         ''' <param name="caseNumber">Номер дела</param>
         Public Sub OpenKadArbitrUrl(ByVal caseNumber As String) Implements ISchedullerExternal.OpenKadArbitrUrl
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK132)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SchedullerGoCaseUrl)
             ' The trailing slash is trimmed so the joined URL has exactly one "/" before Card.
             Dim baseUrl = Settings.Instance.ALinkArbitr.TrimEnd("/"c)
             ' The case number is escaped as one query value, so a "/" inside it becomes %2F.
@@ -743,7 +743,7 @@ Namespace BackgroundTasks
                 ElseIf parameters.ContainsKey("exportType") AndAlso parameters("exportType") = "csv" Then
                     ExportAppointments.GenerateCSV(Me.AppState.MainForm, exportTaskList, pathTemplate, pathFolderManager, startDate, endDate)
                 End If
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK162)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ExportAppointments)
             Catch ex As Exception
                 Throw New Exception("Ошибка при экспорте процедуры", ex)
             End Try
@@ -1016,7 +1016,7 @@ Namespace BackgroundTasks
         ''' </summary>
         Public Function ShowUserList() As Boolean Implements ISchedullerExternal.ShowUserList
             Try
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK123)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenUserListFromScheduleContentView)
                 Me.Controller.DoCommand(GARTARO.Common.CS.AppCommands.User.ShowAll)
             Catch ex As Exception
                 Logger.ErrorFormat("Ошибка при показе списка пользователей: {0}", ex)
@@ -1032,35 +1032,35 @@ Namespace BackgroundTasks
         ''' Отправка собыйтий статистики по смене режима отображения описания
         ''' </summary>
         Public Sub OnChangeDescriptionMode() Implements ISchedullerExternal.OnChangeDescriptionMode
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK127)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SchedullerShowReport)
         End Sub
 
         ''' <summary>
         ''' Отправка собыйтий статистики по смене ответственного
         ''' </summary>
         Public Sub OnChangeAssignee() Implements ISchedullerExternal.OnChangeAssignee
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK128)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SchedullerSelectAssignee)
         End Sub
 
         ''' <summary>
         ''' Отправка собыйтий статистики по смене состояния задачи
         ''' </summary>
         Public Sub OnChangeTaskStatus() Implements ISchedullerExternal.OnChangeTaskStatus
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK129)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SchedullerChangeTaskStatus)
         End Sub
 
         ''' <summary>
         ''' Отправка собыйтий статистики по принятию значения Отправка в Google Календарь
         ''' </summary>
         Public Sub OnAcceptSendToGoogleCalendar() Implements ISchedullerExternal.OnAcceptSendToGoogleCalendar
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK130)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SchedullerSetSyncGoogleCalendar)
         End Sub
 
         ''' <summary>
         ''' Отправка собыйтий статистики по активации вкладки История
         ''' </summary>
         Public Sub OnSelectHistoryTab() Implements ISchedullerExternal.OnSelectHistoryTab
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RBK131)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SchedullerShowHistoryTab)
         End Sub
 
 #End Region

@@ -379,7 +379,7 @@ Public Class MailOutController
 
         GenerateInventoryDocument(AMAState)
 
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.EnclosePrint107, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrintInventoryAttachmentsDocument, Nothing)
     End Sub
 
     Protected Overrides Sub DoAddComment()
@@ -875,7 +875,7 @@ Public Class MailOutController
             If (form.exportExcelModel.ExportType = "0") Then
                 MyBase.DoCommand("GridReport")
             Else
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.OtherDataExportExcelMailout, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ExportMailOutBySelectedProceduresOrManager, Nothing)
 
                 Dim excelTable As New GARTARO.Data.CS.Documents.ExportExcel.MailExcelTable(CreditorClaims.WorkspaceState.CurrentManagerId, form.exportExcelModel)
 
@@ -888,7 +888,7 @@ Public Class MailOutController
     End Sub
 
     Protected Sub ExportModulePackage(ByVal isReexportPackage As Boolean)
-        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ReexportPackage, Nothing)
+        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DM_EVRONO_ASSISTANT_SEND_DOCUMENT, Nothing)
 
         Dim path As String
         If isReexportPackage Then

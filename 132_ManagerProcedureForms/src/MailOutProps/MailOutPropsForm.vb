@@ -1032,10 +1032,10 @@ Partial Public Class MailOutPropsForm
         ' The statistic is sent only on the transition from unset to set, not on every save with
         ' the flag on.
         If Not ob_OldIncludeReportOtherData AndAlso cbInReportOtherData.Checked Then
-            controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ManReport_MailOut, Nothing)
+            controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.MailOutOtherDataCheckBox, Nothing)
         End If
 
-        If Not String.IsNullOrEmpty(txtMailOutComment.Text) AndAlso txtMailOutComment.Text <> OldMailOutComment Then controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ReportMeasures_RussianPostComment, Nothing)
+        If Not String.IsNullOrEmpty(txtMailOutComment.Text) AndAlso txtMailOutComment.Text <> OldMailOutComment Then controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.MailOutChangeComment, Nothing)
 
         If cbResponseWaiting.Checked Then App.Analytics.CardIndex.DataMartStatisticSender.SendStatisticBySection(CStr(485))
 

@@ -109,7 +109,7 @@ Partial Public Class AccountTransactionForm
                 ' Button1 is the open-dependents button. Statistics are sent before the editor
                 ' opens.
                 If buttonResult = CustomButtonResult.Button1 Then
-                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, DMStatisticSections.OpenDependentsFromTransaction, Nothing)
+                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, DMStatisticSections.OpenDebtorPhysicalTabFromDependentWarning, Nothing)
                     Dim debtorForm As New DebtorEditorDialog(_manProcId, "DebtorPhysicalProps")
                     Dim dialogRes As DialogResult
                     Using debtorForm

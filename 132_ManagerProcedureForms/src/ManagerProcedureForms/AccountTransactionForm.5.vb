@@ -304,7 +304,7 @@ Namespace ManagerProcedureForms
                 If IsDocumentTypeRequired Then
                     If (Not HasBankCard) AndAlso _accountingType = DBCommon.AccountingTypeEnum.Income Then
                         ' Income that is not from a bank card is counted in statistics section C.
-                        controller.DoSendStatisticToDatamart(DMStatisticSections.C, _dbTransaction)
+                        controller.DoSendStatisticToDatamart(DMStatisticSections.Statistic_ProcessDataOfMovingFunds, _dbTransaction)
                         ' проверяем плательщика средств в случае прихода на то, чтобы он являлся дебитором.
                         Dim deptorDebtDS As DeptorsDebtDS
                         Dim availableForClosingDebtorDebts As List(Of DeptorsDebtDS.DeptorsDebtRow) = Nothing
@@ -360,16 +360,16 @@ Namespace ManagerProcedureForms
                         ' claim, cancel mode, prefilled basing, otherwise AL.
                         If _isClaimHidden Then
                             If Not GetManProcRow Is Nothing AndAlso DBCommon.GetProcedureType(GetManProcRow.procedure_id, _dbTransaction) = DBCommon.ManagerProcedureType.PropertyRealization Then
-                                controller.DoSendStatisticToDatamart(DMStatisticSections.AH, _dbTransaction)
+                                controller.DoSendStatisticToDatamart(DMStatisticSections.Statistic_CostsByTypeOfSubsidiaryResources, _dbTransaction)
                             End If
                         ElseIf _isClaimRequired Then
-                            controller.DoSendStatisticToDatamart(DMStatisticSections.AI, _dbTransaction)
+                            controller.DoSendStatisticToDatamart(DMStatisticSections.Statistic_AdministrativeExpenses, _dbTransaction)
                         ElseIf _isClaimCancelMode Then
-                            controller.DoSendStatisticToDatamart(DMStatisticSections.AK, _dbTransaction)
+                            controller.DoSendStatisticToDatamart(DMStatisticSections.Statistic_LocalMeansByApprovedEmployees, _dbTransaction)
                         ElseIf _isBasingPrefilled Then
-                            controller.DoSendStatisticToDatamart(DMStatisticSections.AJ, _dbTransaction)
+                            controller.DoSendStatisticToDatamart(DMStatisticSections.Statistic_MaintenanceCostsOfManager, _dbTransaction)
                         Else
-                            controller.DoSendStatisticToDatamart(DMStatisticSections.AL, _dbTransaction)
+                            controller.DoSendStatisticToDatamart(DMStatisticSections.Statistic_CostsForThePurchaseOfOtherProperty, _dbTransaction)
                         End If
                     End If
                 End If
@@ -530,7 +530,7 @@ Namespace ManagerProcedureForms
 
                 ' Для счётчика статистики залога
                 If Not _isFileAttached AndAlso cbMortgagedProperty.Checked Then
-                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, Me._manProcId, DMStatisticSections.GET_COLLATERAL_TO_THE_DEPOSITOR, _dbTransaction)
+                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, Me._manProcId, DMStatisticSections.FormAccountTransactionPropsMortgagedPropertyChecked, _dbTransaction)
                 End If
 
                 TransactionId = newTransaction.transaction_id

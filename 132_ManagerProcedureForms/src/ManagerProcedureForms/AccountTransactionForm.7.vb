@@ -381,7 +381,7 @@ Partial Public Class AccountTransactionForm
       frm.SelectTabOnLoadForm = frm.GetHistTabName
       frm.ShowDialog(Me)
 
-      CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.WorkWithCreditors_CreditorClaim, Nothing)
+      CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreditorsAccountsLinkedEdit, Nothing)
     Else
       Dim dmRegistry As New CreditorRegistryDS()
       dmRegistry.Merge(Me.GetCreditorRegistryDS)

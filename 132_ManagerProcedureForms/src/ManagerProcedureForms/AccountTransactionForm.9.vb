@@ -405,7 +405,7 @@ Partial Public Class AccountTransactionForm
 
         If selectionList IsNot Nothing Then
             _selectionList = selectionList
-            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, DMStatisticSections.FormAccountTransaction, Nothing)
+            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, DMStatisticSections.FormSelectionCollateralPropertySaveClick, Nothing)
 
             linkMortgagedProperty.Text = SelectionCollateralPropertyController.GetLinkTextBySelected(GetSelectionList)
         End If

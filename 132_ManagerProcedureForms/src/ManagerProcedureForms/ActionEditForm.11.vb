@@ -327,7 +327,7 @@ Namespace ManagerProcedureForms
       LogsController.AddInfoToLogAboutGenerationDocument(_procedureId, FolderId,
                                                          GetSelectedDocument.name, tPath, GetSelectedDocument.document_id, Logs.ActionType.Generation,
                                                          Logs.SectionType.ManagerProcedureActionDoc, "Document")
-      SendStatistic(DMStatisticSections.GenerateDocxDocument)
+      SendStatistic(DMStatisticSections.FormActionPropsGenerateDocumentFromOpenXML)
     End Sub
 
     Private Shared Sub SendStatistic(section As DMStatisticSections)
@@ -386,25 +386,25 @@ Namespace ManagerProcedureForms
         ' These calls use DirectCast and throw if the controller is not a MainController, whereas
         ' SendStatistic checks with TryCast. The statistics are sent before generation, even if
         ' the user cancels later.
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DocumentKindE, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestRequestForDeposit, Nothing)
       End If
       If IsItemOfKindF() Then
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DocumentKindF, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestRequest, Nothing)
       End If
       If IsItemOfKindA() Then
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DocumentKindA, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestDebtorReestrUpdateRequest, Nothing)
       End If
       If IsItemOfKindB() Then
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DocumentKindB, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateRequestCommitteeCreditorsApplication, Nothing)
       End If
       If IsItemOfKindC() Then
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DocumentKindC, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentApplicationRequestLiquidationDone, Nothing)
       End If
       If PostalAddressSelected Then
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MailOutPostalAddress, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormActionPropsSetPostalAddressAndOpenDocument, Nothing)
       End If
       If ContactEmailSelected Then
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MailOutContactEmail, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormActionPropsSetContactEmailAndOpenDocument, Nothing)
       End If
       If _hasSpouseParam Then
         DataMartStatisticSender.SendStatisticBySection(CStr(486))

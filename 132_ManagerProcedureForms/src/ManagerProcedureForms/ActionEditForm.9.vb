@@ -45,7 +45,7 @@ Namespace ManagerProcedureForms
                         ' before custom. The statistic is sent only when custom is set and true.
                         If Not docds_row.IscustomNull Then
                             If docds_row.custom Then
-                                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.c4, Nothing)
+                                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenDocTreeNode, Nothing)
                             End If
                         End If
                         ' The form starts from the current recipient list. The list is replaced
@@ -76,7 +76,7 @@ Namespace ManagerProcedureForms
                             ContinueReasonText = String.Format("Выбрано: {0} {1}", procedureReason.SelectedReasonCount, StringUtils.GetNumEnding(procedureReason.SelectedReasonCount, New String() {"причина", "причины", "причин"}))
                         End If
                         CType(ctlParamGrid.Grid.DataRows(binderIndex), Xceed.Grid.CellRow).Cells("value").Value = ContinueReasonText
-                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.c12, Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SelectReasonToProcedureContinue, Nothing)
                     End If
 
                 ElseIf dataName = "spouse.info" Then
@@ -214,7 +214,7 @@ Namespace ManagerProcedureForms
             Dim statsended As Boolean = IsItemOfKindG()
 
             If statsended Then
-                SendStatistic(DMStatisticSections.c01101)
+                SendStatistic(DMStatisticSections.FormActionProps_ХодатайствоОбИстребованииДоказательствУТретьихЛиц_ДанныеИзЗапроса_Выбрать)
             End If
 
             If form.ShowDialog(Me) = DialogResult.OK Then
@@ -223,7 +223,7 @@ Namespace ManagerProcedureForms
                 If Not form._selectedRow Is Nothing Then
 
                     If statsended Then
-                        SendStatistic(DMStatisticSections.c01102)
+                        SendStatistic(DMStatisticSections.ХодатайствоОбИстребованииДоказательствУТретьихЛиц_ДанныеИзЗапроса_OK)
                     End If
 
                     MailOutChosen = True
@@ -333,16 +333,16 @@ Namespace ManagerProcedureForms
                     Dim isTestManager As Boolean = CBool(IIf(ManagerBO.GetManagerName(_managerId, False, Nothing, False, Nothing).Equals("Тестов Тест Тестович"), True, False))
                     GenerationBO.OpenDocument(CType(.Item(.CurrentRowIndex, 0), Guid), LicenseState.LicenseState.IsTrial, isTestManager, False, "", FolderId)
                     Dim controller As MainController = CType(AMABaseController.Instance, MainController)
-                    controller.DoSendStatisticToDatamart(DMStatisticSections.ArchiveDocumentOpened, Nothing)
+                    controller.DoSendStatisticToDatamart(DMStatisticSections.OpenDocumentFromArchive, Nothing)
                     ' Buckets are 0–30, 31–180 and over 180 days. An unknown creation date gives 0
                     ' and is counted as up to 30 days.
                     Dim ageDays As Long = GetArchiveAgeDays(archiveId)
                     If ageDays <= 30 Then
-                        controller.DoSendStatisticToDatamart(DMStatisticSections.ArchiveDocumentAgeUpTo30Days, Nothing)
+                        controller.DoSendStatisticToDatamart(DMStatisticSections.OpenDocumentFromArchiveLess30Days, Nothing)
                     ElseIf ageDays > 30 AndAlso ageDays <= 180 Then
-                        controller.DoSendStatisticToDatamart(DMStatisticSections.ArchiveDocumentAgeUpTo180Days, Nothing)
+                        controller.DoSendStatisticToDatamart(DMStatisticSections.OpenDocumentFromArchiveLess180Days, Nothing)
                     Else
-                        controller.DoSendStatisticToDatamart(DMStatisticSections.ArchiveDocumentAgeOver180Days, Nothing)
+                        controller.DoSendStatisticToDatamart(DMStatisticSections.OpenDocumentFromArchiveMore180Days, Nothing)
                     End If
                 End If
             End With

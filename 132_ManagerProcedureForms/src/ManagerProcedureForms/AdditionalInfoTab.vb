@@ -196,7 +196,7 @@ Public Class AdditionalInfoTab
         Else
             depositInfo.TransferInFavorOfAU = True
         End If
-        CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SectionID_AMA_ManagerProcedure_AdditionalTab_OpenInfoAboutDeposit, Nothing)
+        CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.OpenFormDeposit, Nothing)
 
         Dim newFormDepositInfo = BackgroundTasks.DepositInfoService.EditDepositInfo(ManProc.manproc_id, ManProc.procedure_id, depositInfo, CType(Parent, System.Windows.Forms.IWin32Window))
         If newFormDepositInfo IsNot Nothing Then

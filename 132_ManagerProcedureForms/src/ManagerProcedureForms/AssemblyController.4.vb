@@ -239,21 +239,21 @@ Namespace ManagerProcedureForms
             ' raised.
             Dim controller As MainController = TryCast(AMABaseController.Instance, MainController)
             If controller IsNot Nothing Then
-                controller.DoSendStatisticToDatamart(DMStatisticSections.OpenAssembliesFline, Nothing)
+                controller.DoSendStatisticToDatamart(DMStatisticSections.AssemblySaveAsZip, Nothing)
             End If
         End Sub
 
         Public Sub SendStatisticsSection408()
             Dim controller As MainController = TryCast(AMABaseController.Instance, MainController)
             If controller IsNot Nothing Then
-                controller.DoSendStatisticToDatamart(DMStatisticSections.OpenAssignmentsList, Nothing)
+                controller.DoSendStatisticToDatamart(DMStatisticSections.AssemblyZipSignature, Nothing)
             End If
         End Sub
 
         Public Sub SendStatisticsSection409()
             Dim controller As MainController = TryCast(AMABaseController.Instance, MainController)
             If controller IsNot Nothing Then
-                controller.DoSendStatisticToDatamart(DMStatisticSections.PrintTemplateDocuments, Nothing)
+                controller.DoSendStatisticToDatamart(DMStatisticSections.AssemblyZipWithoutSignature, Nothing)
             End If
         End Sub
 
@@ -409,7 +409,7 @@ Namespace ManagerProcedureForms
                 ' cleared.
                 If show Then
                     ' Редактирование протокола собрания и очной части заочного собрания
-                    Me.DoSendStatisticToDatamart(DMStatisticSections.AssemblyMeetingProtocolEditing, Nothing)
+                    Me.DoSendStatisticToDatamart(DMStatisticSections.CreditorMeetingsProtocol, Nothing)
                 End If
             End If
         End Sub

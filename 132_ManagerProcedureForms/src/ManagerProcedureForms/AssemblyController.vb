@@ -200,7 +200,7 @@ Partial Public Class AssemblyController
             Dim initats As String = JsonConvert.SerializeObject(assembly.Initiators)
             If initats <> currentAssembly.InitiatorsJson Then
                 If assembly.Initiators.Any(Function(i) i.IsCreditor) Then
-                    DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CreditorMeeting_AssemblyPageCreditorHasBeenMarkedAsInitiator, Nothing)
+                    DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.MeetingInitiators, Nothing)
                 End If
             End If
             currentAssembly.InitiatorsJson = initats
@@ -312,7 +312,7 @@ Partial Public Class AssemblyController
         ' statistic.
         If assembly.Initiators IsNot Nothing AndAlso assembly.Initiators.Length > 0 Then
             If assembly.Initiators.Any(Function(i) i.IsCreditor) Then
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CreditorMeeting_AssemblyPageCreditorHasBeenMarkedAsInitiator, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.MeetingInitiators, Nothing)
             End If
             newAssembly.InitiatorsJson = JsonConvert.SerializeObject(assembly.Initiators)
         Else
@@ -322,7 +322,7 @@ Partial Public Class AssemblyController
         assembly.Initiators = Nothing
 
         If assembly.IsRepeatedMeeting Then
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CreditorMeeting_AddRepeatedMeetingHasBeenInitiated, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SetCheckboxRepeatedMeeting, Nothing)
         End If
 
         ' This must run before the JSON is stored, because the flag is saved together with the new

@@ -167,7 +167,7 @@ Public Class AttachedFilesTab
                 lf.Save(GetAttacedFilesPath)
                 attachedFiles.Add(lf.FileName)
             Next
-            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SectionID_AMA_ManagerProcedure_AddAttachedFileInAdditionalsTab, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.AttachFileManagerProcedure, Nothing)
             GoogleAnalytics.Instance.SendAction("Свойства процедуры", "Добавить файл", "Добавление файла в Свойствах процедуры")
         End If
         Return Newtonsoft.Json.JsonConvert.SerializeObject(attachedFiles)

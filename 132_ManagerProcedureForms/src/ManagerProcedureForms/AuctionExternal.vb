@@ -46,7 +46,7 @@ Namespace ManagerProcedureForms
             If AMAState.DebtorID <> Guid.Empty AndAlso AMAState.ManProcId <> Guid.Empty AndAlso AMAState.ProcedureID <> Guid.Empty Then
                 _browser.Visible = True
                 _browser.Navigate(PathHelper.BiddingHtmlPath)
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Auction, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.OpenOldAuction, Nothing)
                 InitToolbar()
             Else
                 _browser.Visible = False
@@ -149,7 +149,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Public Sub OnCreateNewAuction() Implements IAuctionExternal.OnCreateNewAuction
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.AuctionCreateNew, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SMS_Create_Auction, Nothing)
         End Sub
 
         Public Sub OpenUrl(url As String) Implements IAuctionExternal.OpenUrl
@@ -360,7 +360,7 @@ Namespace ManagerProcedureForms
             OBVEVO.Interop.Elrolor.PostTradeMessage(Global.CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm, message)
             ' The statistic is sent only after posting; if PostTradeMessage throws, none is
             ' recorded.
-            DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.AuctionEFRSB, Nothing)
+            DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SendEfrsbMeassageOldAuction, Nothing)
         End Sub
 
         Public Sub DeleteLot(ByVal lots As String)

@@ -157,7 +157,7 @@ Namespace ManagerProcedureForms
                 Dim updatedClaims = RegistryImporter.ImportRegistryClaims(buildingImportInfos, CurrentState.ManProcId, _initDocumentID)
 
                 ' Statistics are sent even when no claim was updated.
-                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, CurrentState.ManProcId, DMStatisticSections.ClaimImportFromClipboard, Nothing)
+                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, CurrentState.ManProcId, DMStatisticSections.ImportBuildingCreditorClaimsFromClipboard, Nothing)
 
                 _logger.Info("Импорт РЖП из буфера обмена закончен. Обновление грида")
 

@@ -33,7 +33,7 @@ Namespace ManagerProcedureForms
             m_Controller = commandController
             m_section = section
             ' Can be Nothing, in which case CreateItems adds no items.
-            m_Items = SectionNameHelper.GetActions(section.Name)
+            m_Items = SectionCatalog.GetPanelActions(section.Name)
             m_imageBackground = section.ImageBackground
 
             CreateItems()
@@ -142,7 +142,7 @@ Namespace ManagerProcedureForms
             Get
                 ' Resolved from the section name on every read. ExecuteCommand uses the controller
                 ' passed to the constructor instead.
-                Return SectionNameHelper.GetController(m_section.Name)
+                Return SectionCatalog.GetControllerInstance(m_section.Name)
             End Get
         End Property
         ''' <summary>
@@ -450,7 +450,7 @@ Namespace ManagerProcedureForms
             Get
                 ' Converted to a command because groups are identified by Command.
                 Dim section As String = AMAState.CurrentSection
-                Return SectionNameHelper.GetCommand(section)
+                Return SectionCatalog.GetSectionName(section)
             End Get
         End Property
         ''' <summary>
@@ -614,7 +614,7 @@ Namespace ManagerProcedureForms
             If TypeOf AMABaseController.Instance Is SectionController Then
                 CreateGroup(AmaSections.Sections)
             Else
-                CreateGroup(SectionNameHelper.GetSections(Nothing))
+                CreateGroup(SectionCatalog.GetSections(Nothing))
             End If
         End Sub
 

@@ -343,7 +343,7 @@ Partial Public Class CreditorsNotificationForm
                 Me.Enabled = True
 
                 ' Statistics are sent after success, failure and cancel alike.
-                Call CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreditorNotificationPrint, Nothing)
+                Call CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.PacketCreditorsNotificationPrint, Nothing)
             End Sub
         If Not _backgroundThread.IsBusy Then
             progressForm = Progress.Start(Me, "Уведомление кредиторов о введении процедуры", "Формируем название файла", True, False)
@@ -456,7 +456,7 @@ Partial Public Class CreditorsNotificationForm
                 Cursor = Cursors.Default
                 Enabled = True
 
-                Call CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreditorNotificationGetDoc, Nothing)
+                Call CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.PacketCreditorsNotificationEdit, Nothing)
             End Sub
         If Not _backgroundThread.IsBusy Then
             progressForm = Progress.Start(Me, "Уведомление кредиторов о введении процедуры", "Формируем название файла", True, False)
@@ -671,7 +671,7 @@ Partial Public Class CreditorsNotificationForm
                 Cursor = Cursors.Default
                 Enabled = True
 
-                Call CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreditorNotificationSaveAsOnePDF, Nothing)
+                Call CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.PacketCreditorsNotificationSavePdfAsOne, Nothing)
             End Sub
         If Not _backgroundThread.IsBusy Then
             progressForm = Progress.Start(Me, "Уведомление кредиторов о введении процедуры", "Формируем название файла", True, False)
@@ -810,7 +810,7 @@ Partial Public Class CreditorsNotificationForm
                 Cursor = Cursors.Default
                 Enabled = True
 
-                Call CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreditorNotificationSaveAsManyPDF, Nothing)
+                Call CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.PacketCreditorsNotificationSavePdfAsMany, Nothing)
             End Sub
         If Not _backgroundThread.IsBusy Then
             progressForm = Progress.Start(Me, "Уведомление кредиторов о введении процедуры", "Формируем название файла", True, False)
@@ -894,7 +894,7 @@ Partial Public Class CreditorsNotificationForm
     End Function
 
     Public Sub OnAttachSign() Implements IExternalPacketCreditorsNotification.OnAttachSign
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreditorNotificationAttachSign, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.PacketCreditorsNotificationAddManagerSignImage, Nothing)
     End Sub
 
     Public Function SearchContacts(query As String) As String Implements IExternalPacketCreditorsNotification.SearchContacts

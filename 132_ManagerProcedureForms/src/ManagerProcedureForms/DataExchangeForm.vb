@@ -283,10 +283,10 @@ Namespace ManagerProcedureForms
             End If
 
             If Not tempSettings.BackgroundTasksSettings.SaveReportInWordForDaysBefore AndAlso exchangeSettings.BackgroundTasksSettings.SaveReportInWordForDaysBefore Then
-                SendToDatamart(DMStatisticSections.AutomaticSaveReportInWordSettings)
+                SendToDatamart(DMStatisticSections.BackgroundSavingOfReportsToWord)
             End If
             If Not tempSettings.BackgroundTasksSettings.AutomaticSendingReportsToCreditorsByEmailForDaysBefore AndAlso exchangeSettings.BackgroundTasksSettings.AutomaticSendingReportsToCreditorsByEmailForDaysBefore Then
-                SendToDatamart(DMStatisticSections.AutomaticSendReportsToCreditorsSettings)
+                SendToDatamart(DMStatisticSections.BackgroundSendingOfTheReportToCreditors)
             End If
         End Sub
 
@@ -416,7 +416,7 @@ Namespace ManagerProcedureForms
                     Dim actionType As String = "Click"
                     ga.SendAction(CategoryGoogleCalendar, actionType, ActionAttachToGoogleCalendar)
 
-                    SendToDatamart(DMStatisticSections.AttachGoogleCalendar)
+                    SendToDatamart(DMStatisticSections.GoogleCalendarAttach)
 
                 Catch ex As Exception
                     log.ErrorFormat("Ошибка при синхронизации GA: {0}", ex)
@@ -712,19 +712,19 @@ Namespace ManagerProcedureForms
 #Region "GA"
 
         Public Sub OnSaveBackgroundSettings() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.OnSaveBackgroundSettings
-            SendToDatamart(DMStatisticSections.DefaultSetBackgroundTasks)
+            SendToDatamart(DMStatisticSections.DataTransferBackgroundSettings)
         End Sub
 
         Public Sub OnSaveSyncPhotoPath() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.OnSaveSyncPhotoPath
-            SendToDatamart(DMStatisticSections.SyncPhotoPath)
+            SendToDatamart(DMStatisticSections.DataTransferSyncPhotoSettings)
         End Sub
 
         Public Sub OnSendKmForBiddingChecked() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.OnSendKmForBiddingChecked
-            SendToDatamart(DMStatisticSections.SendKmForBiddingChecked)
+            SendToDatamart(DMStatisticSections.DataExchangeSetSendKmForBidding)
         End Sub
 
         Public Sub OnGaltenorTabEnterFirstTime() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.DataExchange.IExternalDataExchange.OnGaltenorTabEnterFirstTime
-            SendToDatamart(DMStatisticSections.OpenDataExchangeBroTabFirstTime)
+            SendToDatamart(DMStatisticSections.DataTransferGaltenorTabEnterFirstTime)
         End Sub
 
         Private Sub SendToDatamart(section As Interop.Datamart.DMStatisticSections)

@@ -87,16 +87,16 @@ Namespace ManagerProcedureForms
             ' confirmation, so they are recorded even if the user then answers No.
             If Not exposureResult.Recepients.Empty Then
                 If exposureResult.Recepients.ToAll Then
-                    app.DoSendStatisticToDatamart(DMStatisticSections.AUTOManprocItemsDatamartToAll, Nothing)
+                    app.DoSendStatisticToDatamart(DMStatisticSections.KMBiddingPrepareSetAllRecepients, Nothing)
                 End If
 
                 If exposureResult.Recepients.ToSelectedPro AndAlso exposureResult.Recepients.SelectedPro IsNot Nothing AndAlso
                    exposureResult.Recepients.SelectedPro.Count > 0 Then
-                    app.DoSendStatisticToDatamart(DMStatisticSections.AUTOManprocItemsDatamartSelectedPro, Nothing)
+                    app.DoSendStatisticToDatamart(DMStatisticSections.KMBiddingPrepareSetProRecepients, Nothing)
                 End If
             End If
 
-            app.DoSendStatisticToDatamart(DMStatisticSections.AUTOManprocItemsForBiddingPpa, Nothing)
+            app.DoSendStatisticToDatamart(DMStatisticSections.KMBiddingPrepareOKButtonClick, Nothing)
 
             ' The user may widen the choice in the dialog to every row in the grid. The cash/VAT
             ' filter is then applied again to the new set.
@@ -116,7 +116,7 @@ Namespace ManagerProcedureForms
             ' Recipients are saved as soon as the user confirms. In local DB mode they stay saved,
             ' but no transfer runs and the exchange flags are not switched on.
             If ConfirmTransfer(session.MainForm, exposureResult.Recepients, items) Then
-                app.DoSendStatisticToDatamart(DMStatisticSections.AUTOManprocItemsForBiddingDS, Nothing)
+                app.DoSendStatisticToDatamart(DMStatisticSections.KMBiddingPrepareConfirmClick, Nothing)
                 ApplyRecipients(items, exposureResult.Recepients, session.ManProcId)
 
                 If Settings.Instance.IsLocalDB Then

@@ -263,7 +263,7 @@ Partial Public Class DebtorCardForm
     End Function
 
     Public Sub OnCardStateChanged() Implements IExternalDebtorCard.OnCardStateChanged
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.RESTRUCTURING_SECTION_DEBTOR_BANK_CARD_MANAGEMENT, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FormDebtorBankCardCardStateChanged, Nothing)
     End Sub
 
 End Class

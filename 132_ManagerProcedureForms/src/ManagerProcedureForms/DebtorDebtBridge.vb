@@ -191,7 +191,7 @@ Namespace ManagerProcedureForms
         ''' different statistic section from the JSON overload, and also before the dialog is shown.
         ''' </summary>
         Public Function AddIncome(owner As IWin32Window, Optional purpose As String = "") As AccountDS.AccountTransactionRow Implements IDebtorDebtBridge.AddIncome
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DebtorDebtAddIncomeTransaction, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.IncomeDebitor, Nothing)
             Dim accounts As New AccountDS()
             Using form As New AccountTransactionForm(AMAState.ManProcId, Guid.Empty, AccountingModelBase.AccountingAccount, DBCommon.AccountingTypeEnum.Income, False, False, False, True, Nothing, Nothing, False, accounts, purpose, Nothing, True)
                 If form.ShowDialog() = DialogResult.OK Then
@@ -212,7 +212,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Public Sub SendStatisticsToDatamartCreateDebtorDebt() Implements IDebtorDebtBridge.SendStatisticsToDatamartCreateDebtorDebt
-            SendStatistic(DMStatisticSections.DebtorDebtCreate)
+            SendStatistic(DMStatisticSections.CreateDebtorDebt)
         End Sub
 
         Public Sub SendStatisticsToDatamartSpecifyRepaidSum() Implements IDebtorDebtBridge.SendStatisticsToDatamartSpecifyRepaidSum

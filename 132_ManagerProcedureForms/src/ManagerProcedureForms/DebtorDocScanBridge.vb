@@ -55,15 +55,15 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Sub SendStatisticsAddPassport() Implements IDebtorDocScanBridge.SendStatisticsAddPassport
-            SendStatisticsToDatamart(DMStatisticSections.DMS_ADD_PASPORT) '475 DMS_ADD_PASPORT
+            SendStatisticsToDatamart(DMStatisticSections.AddDebtorPassportDocument) '475 DMS_ADD_PASPORT
         End Sub
 
         Public Sub SendStatisticsAddINN() Implements IDebtorDocScanBridge.SendStatisticsAddINN
-            SendStatisticsToDatamart(DMStatisticSections.DMS_ADD_INN) '500 DMS_ADD_INN
+            SendStatisticsToDatamart(DMStatisticSections.DebtorAddINNScan) '500 DMS_ADD_INN
         End Sub
 
         Public Sub SendStatisticsAddSNILS() Implements IDebtorDocScanBridge.SendStatisticsAddSNILS
-            SendStatisticsToDatamart(DMStatisticSections.DMS_ADD_SNILS) '501 DMS_ADD_SNILS
+            SendStatisticsToDatamart(DMStatisticSections.DebtorAddSNILSScan) '501 DMS_ADD_SNILS
         End Sub
 
         Private Sub SendStatisticsToDatamart(ByVal sectionCode As DMStatisticSections)

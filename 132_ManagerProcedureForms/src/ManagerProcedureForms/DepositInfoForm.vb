@@ -84,7 +84,7 @@ Public Class DepositInfoForm
         End If
         ' The object must be updated before statistics are sent.
         InitObject()
-        SendToDataMart(DMStatisticSections.SBDeposit)
+        SendToDataMart(DMStatisticSections.SaveDeposit)
         CheckIsDepositActionsFinished()
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
@@ -103,14 +103,14 @@ Public Class DepositInfoForm
         toolTipForBtnDoc.Hide(Me)
         ' The tooltip is disposed so it cannot pop up after the form closes.
         toolTipForBtnDoc.Dispose()
-        SendToDataMart(DMStatisticSections.SBDeposit)
+        SendToDataMart(DMStatisticSections.SaveDeposit)
         CheckIsDepositActionsFinished()
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
     Private Sub CheckIsDepositActionsFinished()
         ' The second statistics section is sent only when the finished box is ticked.
-        If chkIsDepositActionsFinished.Checked Then SendToDataMart(DMStatisticSections.DepositActionsFinished)
+        If chkIsDepositActionsFinished.Checked Then SendToDataMart(DMStatisticSections.SaveDepositPropsWithActionsDepositFinished)
     End Sub
     ''' <summary>
     ''' Отправка сведений в статистику

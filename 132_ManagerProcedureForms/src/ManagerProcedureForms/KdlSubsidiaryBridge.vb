@@ -227,7 +227,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Sub OpenPacketRequest(manProcId As Guid, owner As Form) Implements ISubsidiaryBridge.OpenPacketRequest
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GET_PACKAGES_OPEN_BY_SUBSIDIARY, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SubsidiaryPacketRequest, Nothing)
             Dim fmPacketRequest As New PacketRequestForm(manProcId, PartyKind.Subsidiary, Nothing)
             fmPacketRequest.ShowDialog(owner)
         End Sub

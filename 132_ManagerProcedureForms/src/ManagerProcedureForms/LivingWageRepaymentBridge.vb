@@ -85,7 +85,7 @@ Public Class LivingWageRepaymentBridge
 	''' </summary>
 	Public Sub GeneratePermissonFundDoc(documentHtml As String, accountTransInfo As SaveToPathPermissionFund, Optional progress As Action(Of String) = Nothing) Implements IMassiveRepaymentBridge.GeneratePermissonFundDoc
 		Dim fullFileNameHtml As String = String.Empty
-		DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.MassCrediRegistryCreateDocFormsWritePermissonFund)
+		DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.PermissionFundGeneration)
 		Try
 			progress?.Invoke("Начинаем генерацию документа ""Разрешение о снятии ДС""")
 			Dim fileName = FileNameGen()
@@ -194,7 +194,7 @@ Public Class LivingWageRepaymentBridge
 	''' Создание расхода ДС
 	''' </summary>
 	Public Function CreateRepayment(livingWageInfo As DebtorLivingWageInfo) As String Implements IMassiveRepaymentBridge.CreateRepayment
-		DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.MassCreateTransAcc)
+		DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.CreateRepaymentInMassiveRepayments)
 		Dim err As String
 		Dim accountDs As New AccountDS
 		Dim row = BO.AccountTransactionBO.NewAccountTransactionRow(accountDs)
@@ -278,7 +278,7 @@ Public Class LivingWageRepaymentBridge
 	Public Function OpenDebtorProps(manProcId As Guid, debtorId As Guid, Optional mode As String = Nothing, Optional owner As System.Windows.Forms.IWin32Window = Nothing) As DeptorDS.DeptorRow Implements IMassiveRepaymentBridge.OpenDebtorProps
 		' Statistics are sent only for the payment-receiver mode.
 		If mode = "DebtorReceivingPayments" Then
-			DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.MassCreateTransAccLoadRecivDataDialog)
+			DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.OpenReceivingPaymentsTab)
 		End If
 		Dim frm = If(String.IsNullOrEmpty(mode), New DebtorEditorDialog(manProcId), New DebtorEditorDialog(manProcId, mode))
 		Dim dialogResult = frm.ShowDialog(owner)

@@ -266,7 +266,7 @@ Namespace ManagerProcedureForms
                         ' ShowBackgroundTasks blocks until the dialog closes, so the statistic is
                         ' sent only afterwards. If the dialog path throws, no statistic is
                         ' recorded.
-                        DoSendStatisticToDatamart(DMStatisticSections.ManualLaunchingOfBackgroundTask, Nothing)
+                        DoSendStatisticToDatamart(DMStatisticSections.BackgroundTasksMonitoringBackgroundTasksFromMainMenu, Nothing)
                     Case "ServiceLivingWage"
                         Me.OpenSubsistenceMinimumReference()
                     Case "OpenDatamartConsents"

@@ -339,13 +339,13 @@ Namespace ManagerProcedureForms
                 ' The array length is the manager actions plus the section actions. For example,
                 ' ProPlus adds 3 manager entries, so with 10 section actions the indexes run 0..12
                 ' and the section actions start at index 3.
-                Dim totalActions(managerActions.Count + SectionNameHelper.SectionActions.Length - 1) As Action
+                Dim totalActions(managerActions.Count + SectionCatalog.SectionActions.Length - 1) As Action
                 Dim i As Integer = 0
                 For Each act As Action In managerActions
                     totalActions(i) = act
                     i += 1
                 Next
-                For Each act As Action In SectionNameHelper.SectionActions
+                For Each act As Action In SectionCatalog.SectionActions
                     totalActions(i) = act
                     i += 1
                 Next

@@ -523,7 +523,7 @@ Partial Public Class MainController
                 AMAState.MainForm.Cursor = Cursors.WaitCursor
                 Call New ExporterToXMLFile(home, dialog.FileName).[Do]()
                 ' The statistic is sent only if writing the file did not throw.
-                DoSendStatisticToDatamart(DMStatisticSections.DMS_ExportContactsToXml, Nothing)
+                DoSendStatisticToDatamart(DMStatisticSections.ExportContacts, Nothing)
             Finally
                 AMAState.MainForm.Cursor = Cursors.Default
             End Try

@@ -186,7 +186,7 @@ Partial Public Class MainController
         End If
 
         Dim bridge = New ContactLookupBridge()
-        DoSendStatisticToDatamart(DMStatisticSections.sImportingBankExtract, Nothing)
+        DoSendStatisticToDatamart(DMStatisticSections.ImportBankStatement, Nothing)
         Dim formLoading = New GARTARO.Data.CS.ImportBankStatement.Forms.FormLoadingBankStatement(Global.CreditorClaims.WorkspaceState.CurrentUser.Id, AMAState.ManProcId, DB.g_Connection, bridge)
         formLoading.StartPosition = FormStartPosition.CenterParent
         Dim screenName As String = "Импорт банковской выписки"
@@ -196,7 +196,7 @@ Partial Public Class MainController
         ' OK refreshes the view. Retry switches to the bank extracts orders command instead. Any
         ' other result does neither.
         If result = DialogResult.OK Then
-            DoSendStatisticToDatamart(DMStatisticSections.sEndingImportBankExtract, Nothing)
+            DoSendStatisticToDatamart(DMStatisticSections.ImportBankStatementAcceptOperations, Nothing)
             DoCommand("Refresh")
         ElseIf result = DialogResult.Retry Then
             DoCommand("BankExtractsOrders")
@@ -228,7 +228,7 @@ Partial Public Class MainController
                 Return
             End If
         End If
-        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.sImportKM, Nothing)
+        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ImportKMFromExcel, Nothing)
         sendToImportKM = New OBVEVO.Interop.ImportObjectsKM(AMAState.MainForm)
         If sendToImportKM.Import(AMAState.ManProcId) = DialogResult.Cancel Then
             Return
@@ -245,7 +245,7 @@ Partial Public Class MainController
                 Return
             End If
         End If
-        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.sImportNDS, Nothing)
+        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ImportNDSFromExcel, Nothing)
         sendToImportNDS = New OBVEVO.Interop.ImportNDS(AMAState.MainForm)
         If sendToImportNDS.Import(AMAState.ManProcId) = DialogResult.Cancel Then
             Return
@@ -262,7 +262,7 @@ Partial Public Class MainController
                 Return
             End If
         End If
-        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.sImportCash, Nothing)
+        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ImportCashFromExcel, Nothing)
         sendToImportCash = New OBVEVO.Interop.ImportCash(AMAState.MainForm)
 
         If sendToImportCash.Import(AMAState.ManProcId) = DialogResult.Cancel Then
@@ -280,7 +280,7 @@ Partial Public Class MainController
                 Return
             End If
         End If
-        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.sImportDebtsDebtor, Nothing)
+        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ImportDebtorDebtFromExcel, Nothing)
         sendToImportDebts = New OBVEVO.Interop.ImportDeptorsDebt(AMAState.MainForm)
         If sendToImportDebts.Import(AMAState.ManProcId) = DialogResult.Cancel Then
             Return
@@ -390,7 +390,7 @@ Partial Public Class MainController
         ' inactive support form, and no statistic is sent.
         If Not LicenseState.LicenseState.IsTrial Then
             Alert.Info(AMAState.MainForm, "Внимание! Обновление нормативной базы прекращено в сентябре 2024 года.")
-            Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
+            Me.DoSendStatisticToDatamart(DMStatisticSections.NormativeDataClick, Nothing)
             HelpSystem.ShowDocBase(1001)
 
         Else
@@ -405,7 +405,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowWorkCalendar()
-        DoSendStatisticToDatamart(DMStatisticSections.sWorkCalendar, Nothing)
+        DoSendStatisticToDatamart(DMStatisticSections.OpenCalendar, Nothing)
         Dim workCalendarExternal As WorkCalendar.WorkCalendarExternal = New WorkCalendar.WorkCalendarExternal()
 
         Dim formWorkCalendar As WorkCalendar.Forms.FormWorkCalendar = New WorkCalendar.Forms.FormWorkCalendar(workCalendarExternal)
@@ -455,7 +455,7 @@ Partial Public Class MainController
 
     Public Sub ShowNormativeBaseOrHelp()
         If Not LicenseState.LicenseState.IsTrial Then
-            Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
+            Me.DoSendStatisticToDatamart(DMStatisticSections.NormativeDataClick, Nothing)
             HelpSystem.ShowDocBase(HelpNavigator.TableOfContents)
 
         Else
@@ -618,7 +618,7 @@ Partial Public Class MainController
     End Sub
 
     Private Sub OnProjectGroupAdded()
-        Me.DoSendStatisticToDatamart(DMStatisticSections.sAddProjectGroup, Nothing)
+        Me.DoSendStatisticToDatamart(DMStatisticSections.ProjectGroupCreate, Nothing)
     End Sub
 
     Private Sub OpenMainWindow()

@@ -57,7 +57,7 @@ Partial Public Class MainController
                 ofd.Multiselect = False
 
                 If ofd.ShowDialog() = DialogResult.OK Then
-                    DoSendStatisticToDatamart(DMStatisticSections.Archive)
+                    DoSendStatisticToDatamart(DMStatisticSections.MIRENORUtilOpenArchive)
 
                     Dim fileName = ofd.FileName
 
@@ -96,7 +96,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub FormAccountOpeningRequest()
-        DoSendStatisticToDatamart(DMStatisticSections.Account_Application)
+        DoSendStatisticToDatamart(DMStatisticSections.FormCreateSpecialAccountApp)
 
         _logger.Info($"Инициализация модуля ROSA - формирование заявки на открытие спецсчетов в ПАО ""Совкомбанк"". Выбранная процедура: {AMAState.DebtorShortName}, {DBCommon.GetShortCurrentProcedureName(AMAState.ProcedureType)}")
 

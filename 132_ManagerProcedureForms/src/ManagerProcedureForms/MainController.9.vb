@@ -24,7 +24,7 @@ Partial Public Class MainController
     ''' validates it against the schema, then lists any schema errors.
     ''' </summary>
     Private Async Sub ExportReportToXml()
-        DoSendStatisticToDatamart(DMStatisticSections.ExportReportXml, Nothing)
+        DoSendStatisticToDatamart(DMStatisticSections.MainMenuManagerReportXML, Nothing)
         Progress.Start(AMAState.MainForm, "Экспорт по процедуре в XML", "Выделяем место на дисковом пространстве", False, False)
         Progress.ShowMessage("Загружаем информацию")
         xTimer = New System.Windows.Forms.Timer()

@@ -101,7 +101,7 @@ Partial Public Class MainController
         ' A different root section or the first load marks this as an entry into the section. The
         ' flag is True only while the remembered subsection command below runs, and is cleared
         ' right after it.
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "ActionSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "ActionSection" Or AMAState.IsFirstLoading Then
             AMAState.IsActionSectionEnter = True
         End If
         AMAState.CurrentSection = "ActionSection"
@@ -131,7 +131,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowContactSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "ContactSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "ContactSection" Or AMAState.IsFirstLoading Then
             AMAState.IsContactSectionEnter = True
         End If
         AMAState.CurrentSection = "ContactSection"
@@ -157,7 +157,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowAssemblySection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "AssemblySection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "AssemblySection" Or AMAState.IsFirstLoading Then
             AMAState.IsAssemblySectionEnter = True
         End If
         AMAState.CurrentSection = "AssemblySection"
@@ -198,7 +198,7 @@ Partial Public Class MainController
         m_Inst = New OBVEVO.ElectrSKController(View, Me)
         AMAState.ContentView = New OBVEVO.ElectroSKContentView()
         ' The statistic is sent before the view loads, so it is recorded even if loading fails.
-        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ElectroSKProcSelect, Nothing)
+        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ReskOpenElectroSK, Nothing)
         LoadContentView()
     End Sub
 
@@ -262,7 +262,7 @@ Partial Public Class MainController
 
     Public Sub ShowAuction2Section()
         ' Auction2 is counted on every entry, whether from the menu or from the old-section offer.
-        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Auction2Select, Nothing)
+        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.OpenAuction2Section, Nothing)
 
         AMAState.CurrentSection = "Auction2"
         m_Inst = New OBVEVO.Auction2Controller(View)
@@ -279,7 +279,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowRegistrySection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "RegistrySection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "RegistrySection" Or AMAState.IsFirstLoading Then
             AMAState.IsRegistrySectionEnter = True
         End If
         AMAState.CurrentSection = "RegistrySection"
@@ -305,7 +305,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowRegistryCurSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "RegistryCurSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "RegistryCurSection" Or AMAState.IsFirstLoading Then
             AMAState.IsRegistryCurSectionEnter = True
         End If
         AMAState.CurrentSection = "RegistryCurSection"
@@ -336,7 +336,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowRegistryBuildingsSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "RegistryBuildingsSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "RegistryBuildingsSection" Or AMAState.IsFirstLoading Then
             AMAState.IsRegistryBuildingsSectionEnter = True
         End If
         AMAState.CurrentSection = "RegistryBuildingsSection"
@@ -370,7 +370,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowMailSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "MailSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "MailSection" Or AMAState.IsFirstLoading Then
             AMAState.IsMailSectionEnter = True
         End If
         AMAState.CurrentSection = "MailSection"
@@ -428,7 +428,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowMassaSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "MassaSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "MassaSection" Or AMAState.IsFirstLoading Then
             AMAState.IsMassaSectionEnter = True
         End If
         AMAState.CurrentSection = "MassaSection"
@@ -479,7 +479,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowAccountingSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "AccountingSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "AccountingSection" Or AMAState.IsFirstLoading Then
             AMAState.IsAccountingSectionEnter = True
         End If
         AMAState.CurrentSection = "AccountingSection"
@@ -489,7 +489,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowCashOperationsSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "CashOperationsSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "CashOperationsSection" Or AMAState.IsFirstLoading Then
             AMAState.IsCashOperationsSectionEnter = True
         End If
         AMAState.CurrentSection = "CashOperationsSection"
@@ -537,7 +537,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowAnalyticsSection()
-        If SectionNameHelper.GetRootSection(AMAState.CurrentSection) <> "AnalyticsSection" Or AMAState.IsFirstLoading Then
+        If SectionCatalog.GetSectionName(AMAState.CurrentSection) <> "AnalyticsSection" Or AMAState.IsFirstLoading Then
             AMAState.IsAnalyticsSectionEnter = True
         End If
 
@@ -614,7 +614,7 @@ Partial Public Class MainController
 
         ' The statistic is sent before the dialog opens, so it is counted even when the user
         ' cancels.
-        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.BankruptcyPetitionPhysical, Nothing)
+        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FormBankruptcyPettitionPhysical, Nothing)
 
         formBankruptcyPetitionPhysical.ShowDialog(AMAState.MainForm)
         If formBankruptcyPetitionPhysical.DialogResult = Windows.Forms.DialogResult.OK Then
@@ -652,7 +652,7 @@ Partial Public Class MainController
 
                     ' The statistic is sent only after Process.Start has returned without
                     ' throwing.
-                    DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SigningClue, Nothing)
+                    DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.OpenSignUtil, Nothing)
 
                     isInstalled = True
                 End If
@@ -719,7 +719,7 @@ Partial Public Class MainController
             Try
                 System.Diagnostics.Process.Start(MIRENORAppPath)
                 ' The statistic is sent only when the launch did not throw.
-                SendDatamartStatistic("", "", "", Interop.Datamart.DMStatisticSections.MIRENORAppStart)
+                SendDatamartStatistic("", "", "", Interop.Datamart.DMStatisticSections.OpenMIRENORUtilFromAMAMenu)
             Catch ex As Exception
                 Alert.Error("Произошла ошибка при запуске утилиты подготовки писем для Почты России", ex, Nothing)
                 Exit Sub

@@ -61,15 +61,15 @@ Namespace ManagerProcedureForms
 #Region "Отправка статистики"
 
 		Public Sub SendStatisticsAddPassport() Implements IManagerDocScanBridge.SendStatisticsAddPassport
-			SendStatistic(DMStatisticSections.AddPassport)
+			SendStatistic(DMStatisticSections.ManagerDocumentsAddPassport)
 		End Sub
 
 		Public Sub SendStatisticsAddINN() Implements IManagerDocScanBridge.SendStatisticsAddINN
-			SendStatistic(DMStatisticSections.AddINN)
+			SendStatistic(DMStatisticSections.ManagerDocumentsAddINN)
 		End Sub
 
 		Public Sub SendStatisticsAddSNILS() Implements IManagerDocScanBridge.SendStatisticsAddSNILS
-			SendStatistic(DMStatisticSections.AddSNILS)
+			SendStatistic(DMStatisticSections.ManagerDocumentsAddSNILS)
 		End Sub
 
 		''' <summary>

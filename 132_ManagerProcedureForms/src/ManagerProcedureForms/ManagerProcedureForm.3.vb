@@ -549,7 +549,7 @@ Partial Public Class ManagerProcedureForm
     ''' </summary>
     Private Shared Sub SendProcedureStatistic(procedureTypeId As Guid)
         If DBCommon.IsUserProcedureType(procedureTypeId) Then
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.pnl_prop_Base, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RegisteringCustomProcedure, Nothing)
         End If
     End Sub
 

@@ -54,19 +54,19 @@ Namespace ManagerProcedureForms
                 End If
                 Dim controller As MainController = CType(AMABaseController.Instance, MainController)
                 If Not _isEditable AndAlso _generalTab2.Manager.IsIOManager Then
-                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.oDMStatIpTypeSro, Nothing)
+                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SetCheckboxIOAU, Nothing)
                 End If
                 ' These comparisons read the stored foundation values, so they must run before
                 ' FillProcedureRow overwrites the row. Each statistic fires only when the type
                 ' changes to 2, not when it was already 2.
                 If _procedureDataSet.ManagerProcedure(0).beginFoundation <> 2 AndAlso _generalTab2.BeginFoundation.FoundationType = 2 Then
-                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DeclarerInfoFoundation, Nothing)
+                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SelectResolutionBeginFoundationOnManProcProps, Nothing)
                 End If
                 If _procedureDataSet.ManagerProcedure(0).appointFoundation <> 2 AndAlso _generalTab2.ManagerAssingFoundation.FoundationType = 2 Then
-                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ManagerAssignmentFoundation, Nothing)
+                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SelectResolutionAppointFoundationOnManProcProps, Nothing)
                 End If
                 If _procedureDataSet.ManagerProcedure(0).deceased_foundation <> 2 AndAlso _generalTab2.DeceasedFoundation.FoundationType = 2 Then
-                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DeceasedFoundation, Nothing)
+                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SelectResolutionDeceasedFoundationOnManProcProps, Nothing)
                 End If
                 ' A recovery conversion of a Register procedure is done entirely by MoveRItoUD and
                 ' returns early. None of the transaction, account or folder steps below run.
@@ -240,7 +240,7 @@ Namespace ManagerProcedureForms
                 Me.DialogResult = System.Windows.Forms.DialogResult.OK
                 HasUnsavedContinuation = False
                 If ManagerProcedurePropsRow IsNot Nothing AndAlso Not ManagerProcedurePropsRow.Ismanager_emailNull AndAlso Not String.IsNullOrEmpty(ManagerProcedurePropsRow.manager_email) Then
-                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.EmailConfirmed, Nothing)
+                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FormManagerProcedurePropsSaveWithProcedureEmail, Nothing)
                 End If
                 If _formMode = 3 Then
                     SendProcedureStatistic(procedureRow.procedure_id)

@@ -514,16 +514,16 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
                     GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(
                         DB.g_Connection,
                         bridge)
-                action.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ManagerCreateConcursPackage, Nothing)
+                action.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.UnionPacketRequest, Nothing)
                 Using form As New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(presenter, PathHelper.FormsPath)
                     ' The owner is set before ShowDialog.
                     bridge.SetOwnerWindow(form)
                     form.ShowDialog(Me)
                 End Using
             Else
-                action.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CreatePacketRequest, Nothing)
+                action.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequest, Nothing)
                 If IsExtendedStatistics Then
-                    action.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CreateDocFromFileStorageList, Nothing)
+                    action.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.LetterOfGuaranteesBankruptcyFoundation, Nothing)
                 End If
                 Dim ifrm As New PacketRequestForm(_manProcId, _managerId, _deptorId, _procedureTypeId, PartyKind.Debtor, Nothing)
 

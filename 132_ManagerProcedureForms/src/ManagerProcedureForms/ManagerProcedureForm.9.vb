@@ -171,7 +171,7 @@ Partial Public Class ManagerProcedureForm
                     ' not write back the old group.
                     _procedureDataSet.ManagerProcedure(0).project_group_id = newGroup.Id
 
-                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ChangeProjectGroupBox, Nothing)
+                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ProjectGroupByProcedureSelected, Nothing)
                 Catch ex As Exception
                     MessageBox.Show($"Не удалось перенести процедуру в рабочую группу ""{newGroup.Title}""")
                 End Try

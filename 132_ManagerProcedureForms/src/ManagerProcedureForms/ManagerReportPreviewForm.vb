@@ -518,7 +518,7 @@ Namespace ManagerProcedureForms
             ' Only this exact lowercase type value sends a statistic. Every other value is ignored
             ' without error.
             If auType = "исключенияизкм" Then
-                controller.DoSendStatisticToDatamart(DMStatisticSections.ContictDebtors_A, Nothing)
+                controller.DoSendStatisticToDatamart(DMStatisticSections.ReasonExcludedFromKMInReportAU, Nothing)
             End If
         End Sub
 
@@ -638,7 +638,7 @@ Namespace ManagerProcedureForms
                     ' If the text does not parse, TryParse sets reportDate to Date.MinValue, and
                     ' that value is returned to the page.
                     Date.TryParse(mdb.ReportDateText, reportDate)
-                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, managerProcedureData.manproc_id, DMStatisticSections.AU_DifOfReportStart, Nothing)
+                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, managerProcedureData.manproc_id, DMStatisticSections.PreviewReportAuOnDate, Nothing)
 
                     ' The warning is shown only while the setting is on and the chosen date is not
                     ' today.
@@ -837,7 +837,7 @@ Namespace ManagerProcedureForms
                                     ' This dialog is owned by the main application window, not by
                                     ' the preview form.
                                     If DialogResult.OK = fo.ShowDialog(DirectCast(AMABaseController.Instance, MainController).AMAState.MainForm) Then
-                                        DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, DMStatisticSections.ConfigureCriteria_A, Nothing)
+                                        DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, DMStatisticSections.FormManagerReportSettingsOkPressed, Nothing)
 
                                         ' Results are taken from the dialog before they are
                                         ' converted for the page, so the petition section sent
@@ -1495,7 +1495,7 @@ Namespace ManagerProcedureForms
         ''' Действия на нажатие кнопки в окне выбора адресата
         ''' </summary>
         Public Sub OnClickSelectDocumentRecipient() Implements IManagerReportPreviewExternal.OnClickSelectDocumentRecipient
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SelectAdresseForStoringDebtorNotification_A, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewRecipients, Nothing)
         End Sub
 
         ''' <summary>
@@ -1794,7 +1794,7 @@ Namespace ManagerProcedureForms
             CloseProgress()
 
             ' This statistic is sent whether or not the PDF was produced.
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Pasport_ArbUpravlPDF_A, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ManagerReportPDF, Nothing)
         End Sub
 
         Private Sub EditReportDocument(reportId As String, saveToDefault As Boolean, Optional reportPath As String = Nothing)

@@ -227,7 +227,7 @@ Public Class ManagerReportPreviewForm2
     Public Sub SendStatistic(statisticKey As String) Implements IManagerReportPreviewExternal.SendStatistic
         Dim controller = DirectCast(AMABaseController.Instance, MainController)
         ' Only this exact key sends a statistic; any other key is ignored.
-        If statisticKey = "исключенияизкм" Then controller.DoSendStatisticToDatamart(DMStatisticSections.ReportExcludeDebtorFromRegister)
+        If statisticKey = "исключенияизкм" Then controller.DoSendStatisticToDatamart(DMStatisticSections.ReasonExcludedFromKMInReportAU)
     End Sub
 
     Public Sub SendStatisticToDatamart(sectionId As Integer) Implements IManagerReportPreviewExternal.SendStatisticToDatamart
@@ -1177,7 +1177,7 @@ Public Class ManagerReportPreviewForm2
 
     Public Sub OnClickSelectDocumentRecipient() Implements IManagerReportPreviewExternal.OnClickSelectDocumentRecipient
         Dim actionTrackingController = DirectCast(AMABaseController.Instance, MainController)
-        actionTrackingController.DoSendStatisticToDatamart(DMStatisticSections.ClickButtonSelectDocumentRecipient)
+        actionTrackingController.DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewRecipients)
     End Sub
 
 #Region " Open Report For Printing in PDF "
@@ -1319,7 +1319,7 @@ Public Class ManagerReportPreviewForm2
                                             args.Data, False, "")
 
             Dim controller = DirectCast(AMABaseController.Instance, MainController)
-            controller.DoSendStatisticToDatamart(DMStatisticSections.ReportGeneratingInWord)
+            controller.DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewOpenMSWord)
             Dim analytic As GoogleAnalytics = GoogleAnalytics.Instance
             analytic.SendAction("Превью отчета (главная форма).", "Открыть в MS Word превью отчет", "Открыть в MS Word превью отчет")
         Catch ex As Exception

@@ -735,7 +735,7 @@ Namespace ManagerProcedureForms
                 ' Sent only for tasks whose short wording is "провести ск" or "провести 1ск",
                 ' compared in lower case.
                 If IsDatamartStatisticEnabled() Then
-                    DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.CompleteTask, Nothing)
+                    DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.ManagerTaskCompleteCreditorMeeting, Nothing)
                 End If
 
             Catch exc As Exception
@@ -1042,9 +1042,9 @@ Namespace ManagerProcedureForms
                         ' After the introduction message is posted, a datamart statistic is sent
                         ' only for bankruptcy proceedings and citizen property realization.
                         If manProc.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew) Then
-                            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.IntroductionOfTheProcedure, Nothing)
+                            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.ManagerTaskPublishElrolorCreateKP, Nothing)
                         ElseIf manProc.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) Then
-                            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.ImplementationOfPropertyOfTheCitizen, Nothing)
+                            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.ManagerTaskPublishElrolorCreateRI, Nothing)
                         End If
                     Case "О_собрании_кредиторов"
                         ' A builder debtor uses the Tian assembly type; any other debtor uses

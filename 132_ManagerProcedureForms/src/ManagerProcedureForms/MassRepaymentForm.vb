@@ -88,7 +88,7 @@ Namespace ManagerProcedureForms
         Public Sub OpenInstruction() Implements IMassPaymentExternal.OpenInstruction
             Dim url = InstructionUrlHelper.GetUrl(InstructionUrlIds.FP_DP_OperationListAndExcel)
             OpenUrl(url)
-            GetController.DoSendStatisticToDatamart(DMStatisticSections.DMS_FP_Instruction7, Nothing)
+            GetController.DoSendStatisticToDatamart(DMStatisticSections.OpenMassRepaymentInstruction, Nothing)
         End Sub
 
         ''' <summary>
@@ -147,15 +147,15 @@ Namespace ManagerProcedureForms
             Try
                 _massPaymentBO.AddClaimPayments(model, _sonDoc)
                 'Отправка статистики
-                GetController.DoSendStatisticToDatamart(DMStatisticSections.DMS_FP_StatusRepaymentAfterMassPayment2927, Nothing)
+                GetController.DoSendStatisticToDatamart(DMStatisticSections.CreateMassPayment, Nothing)
 
                 ' Only the calendar dates are compared, so a repayment dated today with any time
                 ' of day does not count as a different date.
                 If DateTime.Compare(model.RepaymentDate.Date, DateTime.Now.Date) <> 0 Then
-                    GetController.DoSendStatisticToDatamart(DMStatisticSections.DMS_FP_StatusRepaymentAfterMassPayment25290, Nothing)
+                    GetController.DoSendStatisticToDatamart(DMStatisticSections.MassRepaymentChangeDate, Nothing)
                 End If
                 If model.CreatingOutcomeType = MassPaymentCreatingOutcomeType.CreateIncomeOrder Then
-                    GetController.DoSendStatisticToDatamart(DMStatisticSections.DMS_FP_StatusRepaymentAfterMassPayment34420, Nothing)
+                    GetController.DoSendStatisticToDatamart(DMStatisticSections.SaveMassRepaymentWithConfirmedOutcomes, Nothing)
                 End If
                 SendGoogleAnalitics("Принять решение о погашении")
                 ' The form closes before the global Refresh command, so the refresh runs without
@@ -177,9 +177,9 @@ Namespace ManagerProcedureForms
             ' Any other payment type code sends nothing.
             Select Case paymentType
                 Case 417
-                    GetController.DoSendStatisticToDatamart(DMStatisticSections.DMS_FP_MoneyCrossClaim56713, Nothing)
+                    GetController.DoSendStatisticToDatamart(DMStatisticSections.MassRepaymentClaimsAccountSelected, Nothing)
                 Case 418
-                    GetController.DoSendStatisticToDatamart(DMStatisticSections.DMS_FP_MoneyCrossClaim56712, Nothing)
+                    GetController.DoSendStatisticToDatamart(DMStatisticSections.MassRepaymentClaimsNotTakeIntoAccountInDistributionFunds, Nothing)
             End Select
         End Sub
 

@@ -35,7 +35,7 @@ Namespace ManagerProcedureForms
             Select Case messageObject.Type
                 Case OBVEVO.Data.DBCommon.MessageObjectType.Document
                     ShowActionDocument(messageObject)
-                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Section23, Nothing)
+                    controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ken_events, Nothing)
                 Case OBVEVO.Data.DBCommon.MessageObjectType.Contact
                     OpenContactMessage(messageObject.MessageRow.object_id)
                 Case OBVEVO.Data.DBCommon.MessageObjectType.Manager
@@ -63,7 +63,7 @@ Namespace ManagerProcedureForms
                         ' Section23 is sent in addition to Section22, and only for news whose
                         ' title mentions the mobile app.
                         If IsMobileAppNews(newsRow) Then
-                            controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Section23, Nothing)
+                            controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ken_events, Nothing)
                         End If
                     End If
                 ' News items carry an analytics query id in object_id.
@@ -77,7 +77,7 @@ Namespace ManagerProcedureForms
             End Select
 
             If flag = True Then
-                controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Section22, Nothing)
+                controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.mails_opened, Nothing)
             End If
         End Sub
 

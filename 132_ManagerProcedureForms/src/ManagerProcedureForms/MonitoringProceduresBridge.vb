@@ -16,7 +16,7 @@ Public Class MonitoringProceduresBridge
         Dim MP As MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
         OBVEVO.Reports.BO.ReportBO.PrintManagerProcedureList(MP.AMAState.MainForm.gba.ProceduresList)
         OBVEVO.Analytics.GoogleAnalytics.Instance().SendAction("Процедура", "Печать списка процедур", "Таблица Excel")
-        MP.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Statistic_WithAutoProcedure, Nothing)
+        MP.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.UCProcedureSelectorPrintProcedures, Nothing)
     End Sub
 
     Public Sub OpenDebtorListDoc() Implements GARTARO.MonitoringProcedures.Main.IMonitoringProceduresBridge.OpenDebtorListDoc

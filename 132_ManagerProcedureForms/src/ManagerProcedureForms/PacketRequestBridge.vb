@@ -408,7 +408,7 @@ Public Class PacketRequestBridge
         End If
 
         ' Отправим статистику в Datamart
-        SendStatisticToDatamart(DMStatisticSections.StartMirenorUtility)
+        SendStatisticToDatamart(DMStatisticSections.StartMIRENORUtilFromPacketRequest)
 
         Dim startInfo = New ProcessStartInfo()
         startInfo.FileName = utilityPath

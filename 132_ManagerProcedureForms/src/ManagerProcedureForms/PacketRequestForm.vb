@@ -438,11 +438,11 @@ Partial Public Class PacketRequestForm
         ' Party kinds other than these three send no statistic.
         Select Case _managerProcedureListDataTable
             Case PartyKind.Debtor
-                baseControler.DoSendStatisticToDatamart(DMStatisticSections.SaveDocPacketRequestByDebtor, Nothing)
+                baseControler.DoSendStatisticToDatamart(DMStatisticSections.DebtorPacketRequestSavePDF, Nothing)
             Case PartyKind.Spouse
-                baseControler.DoSendStatisticToDatamart(DMStatisticSections.SaveDocPacketRequestBySpouseDebtor, Nothing)
+                baseControler.DoSendStatisticToDatamart(DMStatisticSections.SpousePacketRequestSavePDF, Nothing)
             Case PartyKind.Subsidiary
-                baseControler.DoSendStatisticToDatamart(DMStatisticSections.SaveDocPacketRequestBySubsidiaryDebtor, Nothing)
+                baseControler.DoSendStatisticToDatamart(DMStatisticSections.SubsidiaryPacketRequestSavePDF, Nothing)
         End Select
     End Sub
 
@@ -482,11 +482,11 @@ Partial Public Class PacketRequestForm
         Dim baseControler = CType(AMABaseController.Instance, MainController)
         Select Case _managerProcedureListDataTable
             Case PartyKind.Debtor
-                baseControler.DoSendStatisticToDatamart(DMStatisticSections.PrintDocPacketRequestByDebtor, Nothing)
+                baseControler.DoSendStatisticToDatamart(DMStatisticSections.PacketRequestPrint, Nothing)
             Case PartyKind.Spouse
-                baseControler.DoSendStatisticToDatamart(DMStatisticSections.PrintDocPacketRequestBySpouseDebtor, Nothing)
+                baseControler.DoSendStatisticToDatamart(DMStatisticSections.SpousePacketRequestPrint, Nothing)
             Case PartyKind.Subsidiary
-                baseControler.DoSendStatisticToDatamart(DMStatisticSections.PrintDocPacketRequestBySubsidiaryDebtor, Nothing)
+                baseControler.DoSendStatisticToDatamart(DMStatisticSections.SubsidiaryPacketRequestPrint, Nothing)
         End Select
         Me.Enabled = True
     End Sub
@@ -646,11 +646,11 @@ Partial Public Class PacketRequestForm
         Dim baseController = CType(AMABaseController.Instance, MainController)
         Select Case _managerProcedureListDataTable
             Case PartyKind.Debtor
-                baseController.DoSendStatisticToDatamart(DMStatisticSections.EditDocPacketRequestByDebtor, Nothing)
+                baseController.DoSendStatisticToDatamart(DMStatisticSections.PacketRequestEdit, Nothing)
             Case PartyKind.Spouse
-                baseController.DoSendStatisticToDatamart(DMStatisticSections.EditDocPacketRequestBySpouseDebtor, Nothing)
+                baseController.DoSendStatisticToDatamart(DMStatisticSections.SpousePacketRequestEdit, Nothing)
             Case PartyKind.Subsidiary
-                baseController.DoSendStatisticToDatamart(DMStatisticSections.EditDocPacketRequestBySubsidiaryDebtor, Nothing)
+                baseController.DoSendStatisticToDatamart(DMStatisticSections.SubsidiaryPacketRequestEdit, Nothing)
         End Select
         Me.Enabled = True
     End Sub
@@ -1675,12 +1675,12 @@ Partial Public Class PacketRequestForm
 
     Public Sub OnAttachSign() Implements IExternalPacketRequest.OnAttachSign
         Dim baseController = CType(AMABaseController.Instance, MainController)
-        baseController.DoSendStatisticToDatamart(DMStatisticSections.AttachSign, Nothing)
+        baseController.DoSendStatisticToDatamart(DMStatisticSections.PacketRequestAddManagerSignImage, Nothing)
     End Sub
 
     Public Sub OnAddCopyOfMarriageCertificate() Implements IExternalPacketRequest.OnAddCopyOfMarriageCertificate
         Dim baseController = CType(AMABaseController.Instance, MainController)
-        baseController.DoSendStatisticToDatamart(DMStatisticSections.AddCopyOfMarriageCertificate, Nothing)
+        baseController.DoSendStatisticToDatamart(DMStatisticSections.PacketRequestAddMarriageDocumentChecked, Nothing)
     End Sub
 
     Public Sub OpenRegulationContactInstruction() Implements IExternalPacketRequest.OpenRegulationContactInstruction

@@ -48,7 +48,7 @@ Public Class PersonFinancialAnalysisForm
     ''' </summary>
     Public Sub SaveAndSendResults(resultsFinanaliz As Результаты)
         Global.GARTARO.Data.CS.FA.BO.Storage.StoreForManProcId(DB.g_Connection, m_ManProcId, resultsFinanaliz)
-        Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, m_ManProcId, Interop.Datamart.DMStatisticSections.Финансовый_анализ_Заполнение_отчета, Nothing)
+        Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, m_ManProcId, Interop.Datamart.DMStatisticSections.FormResultsOfFASave, Nothing)
     End Sub
 
     Public Sub NavigateToParamsPage()
@@ -196,7 +196,7 @@ Public Class PersonFinancialAnalysisForm
     End Function
 
     Public Sub OnCheckNotIncludedReport() Implements IExternalPersonParamsFinanaliz.OnCheckNotIncludedReport
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Создание_ПФА_по_упрощенной_схеме_Финанализ_Неучтенные_отчеты, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FACheckNotIncludedReport, Nothing)
     End Sub
 
     Private Sub ButtonOk_Click(sender As Object, e As EventArgs) Handles ButtonOk.Click

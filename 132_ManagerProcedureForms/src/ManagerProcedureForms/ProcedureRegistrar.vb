@@ -290,7 +290,7 @@ Public Class ProcedureRegistrar
                         ' This statistic is sent only for user procedure types. RegisterProcedure
                         ' sends its own sections whatever the type.
                         If DBCommon.IsUserProcedureType(procedureInfo.ProcedureType) Then
-                            SendStatistic(procedureInfo, DMStatisticSections.REG_Registration)
+                            SendStatistic(procedureInfo, DMStatisticSections.RegisteringCustomProcedure)
                         End If
 
                 End Select
@@ -546,17 +546,17 @@ Public Class ProcedureRegistrar
 
         If procedureInfo.ProcedureType =
             DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) Then
-            SendStatistic(procedureInfo, DMStatisticSections.REG_SelfManagement_converge_procedure)
+            SendStatistic(procedureInfo, DMStatisticSections.sentKMFindBankrToManDMAlternative)
 
             ' Only for Rehabilitation is the second section sent, and only when the debtor is
             ' Deregistred.
             If procedureInfo.Debtor.Deregistred Then
-                SendStatistic(procedureInfo, DMStatisticSections.REG_Self_Management_with_bankruptcy_declaration)
+                SendStatistic(procedureInfo, DMStatisticSections.sentKMFindDeRegBankrToManDM)
             End If
         End If
 
         If procedureInfo.BeginFoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Definition Then
-            SendStatistic(procedureInfo, DMStatisticSections.REG_Arbitration)
+            SendStatistic(procedureInfo, DMStatisticSections.sentKMRegisterProcedureAbstructPerson)
         End If
 
         LogMessage(procedureInfo.Debtor.ShortName,

@@ -377,7 +377,7 @@ Public Class PropertiesForm
             ' анализировать - закрывают сведения о переносах или продолжают пользоваться расчетами
             If Not Common.Settings.Instance.AConsiderTransferAccountTransactionsInTotalSum AndAlso
                 Me.cbConsiderTransferAccountTransactionInTotalSum.Checked Then
-                ValueOnChanged(DMStatisticSections.FromDateSaldoRequirement)
+                ValueOnChanged(DMStatisticSections.FormPropertiesConsiderTransfersInTotalSums)
             End If
 
             Common.Settings.Instance.AConsiderTransferAccountTransactionsInTotalSum = Me.cbConsiderTransferAccountTransactionInTotalSum.Checked
@@ -401,7 +401,7 @@ Public Class PropertiesForm
     ''' </summary>
     Private Sub SendAboutGroupObjectsKMDisabled()
         If Common.Settings.Instance.AGroupObjectsKM AndAlso Not Me.cbGroupObjectsKM.Checked Then
-            ValueOnChanged(DMStatisticSections.Creditor_GroupingCriteria)
+            ValueOnChanged(DMStatisticSections.UncheckingCheckboxObjectsBankruptcyEstateOneGroup)
         End If
     End Sub
 
@@ -518,7 +518,7 @@ Public Class PropertiesForm
     ''' </summary>
     Private Sub cbShowProcedureContinueHistory_CheckedChanged(sender As Object, e As EventArgs)
         If cbShowProcedureContinueHistory.Checked Then
-            CType(UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Procedure_ManagerReportContinueProcedureHistory, Nothing)
+            CType(UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormPropertiesShowProcedureContinueHistoryChecked, Nothing)
         End If
     End Sub
 

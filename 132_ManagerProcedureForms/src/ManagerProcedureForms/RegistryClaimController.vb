@@ -787,7 +787,7 @@ Namespace ManagerProcedureForms
                 EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
 
                 ' Statistics are sent once, for the main row, before group members are moved.
-                CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ClaimRegistration_MovedToOtherQueue, Nothing)
+                CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MoveCreditorClaimToAnotherQueueWithoutDocument, Nothing)
 
                 ' Co-creditor rows move without a further prompt, since the confirmation above
                 ' listed them.
@@ -829,7 +829,7 @@ Namespace ManagerProcedureForms
 
                 EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
 
-                CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ClaimRegistration_MovedToOtherQueue, Nothing)
+                CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MoveCreditorClaimToAnotherQueueWithoutDocument, Nothing)
 
                 If Not ClaimRow.Isclaim_group_idNull Then
                     Dim groupClaims As CreditorRegistryDS = CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
@@ -930,7 +930,7 @@ Namespace ManagerProcedureForms
 
                     EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
 
-                    CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ClaimRegistration_MovedToOtherQueue, Nothing)
+                    CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MoveCreditorClaimToAnotherQueueWithoutDocument, Nothing)
 
                     If Not ClaimRow.Isclaim_group_idNull Then
                         Dim ccds As CreditorRegistryDS = CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
@@ -1030,7 +1030,7 @@ Namespace ManagerProcedureForms
                             lquotaNumStart,
                             lquotaNumEnd,
                             lsuperPartnership)
-                        CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ClaimRegistration_MovedToOtherQueueWithReason, Nothing)
+                        CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MoveCreditorClaimToAnotherQueue, Nothing)
 
                         If Not ClaimRow.Isclaim_group_idNull Then
                             Dim cc As CreditorRegistryDS = CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)

@@ -499,7 +499,7 @@ Public Class RegistryController
         ' Statistics are skipped when the application controller is not a MainController. The
         ' statement form opens either way.
         If appController IsNot Nothing Then
-            appController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.RegistryCreateStatementForm, Nothing)
+            appController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.RegistryOpenCreditorStatement, Nothing)
         End If
 
         ' Показ диалога
@@ -559,7 +559,7 @@ Public Class RegistryController
             'отправка статистики в Datamart
             Dim appController = CType(AMABaseController.Instance, MainController)
             ' CType throws if the application controller is not a MainController.
-            appController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.RegistryCreditorsImportFromExcel, Nothing)
+            appController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ImportCreditorClaimsFromExcel, Nothing)
 
             DoCommand("Refresh")
         End If

@@ -98,7 +98,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Public Sub HandleShown(sender As Object, e As System.EventArgs)
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ClientFormedRegisterListOfClaimsFormerCreditors, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.OpenFormFormationRegisterOfCreditorsClaims, Nothing)
         End Sub
 
         ''' <summary>

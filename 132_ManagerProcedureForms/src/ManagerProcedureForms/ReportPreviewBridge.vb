@@ -442,13 +442,13 @@ Public Class ReportPreviewBridge
         Dim controller = TryCast(OBVEVO.UIBase.AMABaseController.Instance, MainController)
         Select Case status
             Case OBVEVO.Domain.MassReport.ReportStatus.Approve
-                controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_Утвердить_Один, Nothing)
+                controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ChangeReportStatusToApprovedPhysical, Nothing)
             Case OBVEVO.Domain.MassReport.ReportStatus.Send
-                controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_ОтправкаКредиторам, Nothing)
+                controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ChangeReportStatusToSentPhysical, Nothing)
             Case OBVEVO.Domain.MassReport.ReportStatus.Store
-                controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один, Nothing)
+                controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ChangeReportStatusToStoredPhysical, Nothing)
             Case OBVEVO.Domain.MassReport.ReportStatus.Arbitr
-                controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_передан_АУ, Nothing)
+                controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.MassReportSendToArbitr, Nothing)
             Case OBVEVO.Domain.MassReport.ReportStatus.Single
                 controller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.РазделМайПроцедура_Отчеты_УчесьРапорт, Nothing)
         End Select

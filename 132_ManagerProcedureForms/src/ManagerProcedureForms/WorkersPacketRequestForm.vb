@@ -153,7 +153,7 @@ Partial Public Class WorkersPacketRequestForm
     Public Sub OnGenerationCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
 
         Progress.CloseP()
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.tsEditingDocumentWorkPacket, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.WorkersPacketRequestEdit, Nothing)
         GoogleAnalytics.Instance().SendAction("Пакетная генерация запросов", "Редактирование",
                                               String.Format("Редактирование {0} об увольнении сотрудников", If(requestType = TypeWorkerPacketRequest.NotifyOnly, "Уведомления", "Приказа")))
         Me.Enabled = True
@@ -366,7 +366,7 @@ Partial Public Class WorkersPacketRequestForm
 
     Private Sub BackgroundWorkerPrintRequest_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
         Progress.CloseP()
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.tsPrintDocumentWorkPacket, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.WorkersPacketRequestPrint, Nothing)
         GoogleAnalytics.Instance().SendAction("Пакетная генерация запросов", "Печать",
                                             String.Format("Печать {0} об увольнении сотрудников", If(requestType = TypeWorkerPacketRequest.NotifyOnly, "Уведомления", "Приказа")))
 

@@ -248,7 +248,7 @@ Public Class Auction2ContentView
                     If httpMethod = "GET" Then
                         Auction2Controller.LogInstantAjax(action, requestUrl, requestBody)
 
-                        auctionCtrl.DoSendStatisticToDatamart(DMStatisticSections.auction_retp_area_lot_saved, Nothing)
+                        auctionCtrl.DoSendStatisticToDatamart(DMStatisticSections.SaveLotInfoRETP, Nothing)
                         wasActionInProcess = True
                     End If
                 ' This branch never sets wasActionInProcess, so after the link is opened the

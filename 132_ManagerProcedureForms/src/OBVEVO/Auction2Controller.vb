@@ -155,7 +155,7 @@ Namespace OBVEVO
                              ' the task.
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
                              End Try
                          End Try
@@ -175,7 +175,7 @@ Namespace OBVEVO
                              FailAjax(ajaxLog, "Раздел торгов RETP - Произошла ошибка при попытке получить информацию о должнике с помощью модуля RETP.", ex)
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
                              End Try
                          End Try
@@ -195,7 +195,7 @@ Namespace OBVEVO
                              FailAjax(ajaxLog, "Раздел торгов RETP - Произошла ошибка при попытке получить информацию о должнике с помощью модуля RETP.", ex)
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
                              End Try
                          End Try
@@ -215,7 +215,7 @@ Namespace OBVEVO
                              FailAjax(ajaxLog, "Раздел торгов RETP - Произошла ошибка при попытке найти учетные единицы с помощью модуля RETP.", ex)
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
                              End Try
                          End Try
@@ -235,7 +235,7 @@ Namespace OBVEVO
                              FailAjax(ajaxLog, "Раздел торгов RETP - Произошла ошибка при попытке найти учетные единицы с помощью модуля RETP.", ex)
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
                              End Try
                          End Try
@@ -255,7 +255,7 @@ Namespace OBVEVO
                              FailAjax(ajaxLog, "Раздел торгов RETP - Произошла ошибка при попытке получить информацию о должнике с помощью модуля RETP.", ex)
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
                              End Try
                          End Try
@@ -325,7 +325,7 @@ Namespace OBVEVO
                              FailAjax(ajaxLog, "Раздел торгов RETP - Произошла ошибка при удалении фотографий лота.", ex)
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
 
                              End Try
@@ -349,15 +349,15 @@ Namespace OBVEVO
 
             'Проверяется, является ли загруженный документ определенным типом.
             If (documentInfo.filename.ToLower().StartsWith("договор_о_задатке")) Then
-                DoSendStatisticToDatamart(DMStatisticSections.RETP_2_01_DOGOVOR_OB_ZADATKE, Nothing)
+                DoSendStatisticToDatamart(DMStatisticSections.Auction2_OpenDocument_DogovorOZadatke, Nothing)
             ElseIf (documentInfo.filename.ToLower().StartsWith("договор_купли_продажи")) Then
-                DoSendStatisticToDatamart(DMStatisticSections.RETP_2_02_DOGOVOR_KUPLI_PRODAZHI, Nothing)
+                DoSendStatisticToDatamart(DMStatisticSections.Auction2_OpenDocument_DogovorKupliProdazhi, Nothing)
             ElseIf (documentInfo.filename.ToLower().StartsWith("акт_приема_передачи")) Then
-                DoSendStatisticToDatamart(DMStatisticSections.RETP_2_03_AKT_PRIEMA_PEREDACHI, Nothing)
+                DoSendStatisticToDatamart(DMStatisticSections.Auction2_OpenDocument_AktPriemaPeredachiImuschestva, Nothing)
             ElseIf (documentInfo.filename.ToLower().StartsWith("положение_о_торгах")) Then
-                DoSendStatisticToDatamart(DMStatisticSections.RETP_2_04_POLOZHENIE_TORGAH, Nothing)
+                DoSendStatisticToDatamart(DMStatisticSections.Auction2_OpenDocument_PolozhenieOTorgah, Nothing)
             Else
-                DoSendStatisticToDatamart(DMStatisticSections.RETP_2_05_DRUGOE, Nothing)
+                DoSendStatisticToDatamart(DMStatisticSections.Auction2_OpenUnknownDocument, Nothing)
             End If
 
         End Sub
@@ -378,7 +378,7 @@ Namespace OBVEVO
                              FailAjax(ajaxLog, "Раздел торгов RETP - Произошла ошибка при открытии фотографии лота.", ex)
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
 
                              End Try
@@ -403,7 +403,7 @@ Namespace OBVEVO
                              FailAjax(ajaxLog, "Раздел торгов RETP - Произошла ошибка при чтении фотографии лота для ЭТП.", ex)
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
 
                              End Try
@@ -427,7 +427,7 @@ Namespace OBVEVO
                              FailAjax(ajaxLog, "Раздел торгов RETP - Произошла ошибка при переносе фотографий лота после изменения даты торгов.", ex)
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
 
                              End Try
@@ -469,7 +469,7 @@ Namespace OBVEVO
                              FailAjax(ajaxLog, "Раздел торгов RETP - Произошла ошибка при работе с фотографиями лота.", ex)
                              InvokeBrowserCode(webView, scriptName, _errorCode, Nothing, callbackId)
                              Try
-                                 DoSendStatisticToDatamart(DMStatisticSections.RETP_Failed, Nothing)
+                                 DoSendStatisticToDatamart(DMStatisticSections.Auction2_RETP_Exception, Nothing)
                              Catch
 
                              End Try
@@ -490,7 +490,7 @@ Namespace OBVEVO
 
                              ' The statistic is recorded before posting. If recording throws, the
                              ' notice is not posted and the request is reported as failed.
-                             DoSendStatisticToDatamart(DMStatisticSections.RETP_Efrsb, Nothing)
+                             DoSendStatisticToDatamart(DMStatisticSections.SendElrolorMessageRETP, Nothing)
 
                              ' Posted on the UI thread with the current form as owner, so any
                              ' window the post opens belongs to this form.

@@ -41,7 +41,7 @@ Namespace Accounts
                 If taForm.DialogResult = Windows.Forms.DialogResult.OK Then
                     ' Throws InvalidCastException if the base controller does not implement
                     ' MainController.
-                    CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Termination_agreement, Nothing)
+                    CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SaveTerminationAgreement, Nothing)
                     Return taForm.GetTerminationAgreementModel
                 Else
                     Return Nothing

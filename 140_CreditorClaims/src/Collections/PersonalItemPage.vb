@@ -138,7 +138,7 @@ Public Class PersonalItemPage
         ' item would make CreateIncomeForIG exit at once and no income would be offered for this
         ' sale.
         transaction = Nothing
-        If (itm.IsExcluded) Then CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.CEO_utility, Nothing)
+        If (itm.IsExcluded) Then CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.ObjectIsExcludedFromKM, Nothing)
         ' Accounts receivable store their data in the DebtorsDebtItem shape. Every other group
         ' uses PersonalPropertySale.
         If itm.GroupId <> PersonalPropertyGroupsHelper.ACCOUNTS_RECEIVABLE_GROUP Then
@@ -188,7 +188,7 @@ Public Class PersonalItemPage
                 CreateIncomeForIG(propertyItem.SaleAmount, itm.ItemId.ToString(), hasMortgage, title, comment)
             End If
             If propertyItem.OwnedByMortgagee Then
-                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PP_pledger_object, Nothing)
+                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.FormPersonalItemPropsObjectLeftToMorgagee, Nothing)
             End If
         Else
             Dim propertyItem As DebtorsDebtItem = JsonConvert.DeserializeObject(Of DebtorsDebtItem)(itm.ItemInfo)
@@ -211,7 +211,7 @@ Public Class PersonalItemPage
                 CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PP_dz_operated, Nothing)
             End If
             If propertyItem.NotIncluded Then
-                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PPExclusionFromIg, Nothing)
+                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.ObjectNotIncludedInKM, Nothing)
             End If
         End If
         SendAddNewIgPersonalItemEvent()
@@ -225,14 +225,14 @@ Public Class PersonalItemPage
     ''' </summary>
     Private Sub SaveDatamartStatistic(item As PersonalPropertyItem)
         Dim dmUtils As ManagerProcedureForms.MainController = CType(AMABaseController.Instance, ManagerProcedureForms.MainController)
-        dmUtils.DoSendStatisticToDatamart(DMStatisticSections.PP_byn_object, Nothing)
+        dmUtils.DoSendStatisticToDatamart(DMStatisticSections.CreatePersonalItem, Nothing)
         Dim itemInfo = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(item.ItemInfo)
         If itemInfo.ContainsKey("mortgagee") Then
             ' The nested value arrives as a JSON object, so it is turned back into text and read
             ' as a Mortgagee.
             Dim mortgagee = JsonConvert.DeserializeObject(Of Mortgagee)(itemInfo("mortgagee").ToString())
             If Not String.IsNullOrEmpty(mortgagee.ClaimId) Then
-                dmUtils.DoSendStatisticToDatamart(DMStatisticSections.PP_byn_object_claim, Nothing) ' объекты, принадлежащие заложнедержателям, для которых указано требование
+                dmUtils.DoSendStatisticToDatamart(DMStatisticSections.CreatePersonalItemWithMortgagee, Nothing) ' объекты, принадлежащие заложнедержателям, для которых указано требование
             End If
         End If
     End Sub
@@ -300,7 +300,7 @@ Public Class PersonalItemPage
         If itm.GroupId <> PersonalPropertyGroupsHelper.ACCOUNTS_RECEIVABLE_GROUP Then
             Dim propertyItem As PersonalPropertySale = JsonConvert.DeserializeObject(Of PersonalPropertySale)(itm.ItemInfo)
             If propertyItem.OwnedByMortgagee Then
-                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PP_pledger_object, Nothing)
+                CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.FormPersonalItemPropsObjectLeftToMorgagee, Nothing)
             End If
         Else
             Dim propertyItem As DebtorsDebtItem = JsonConvert.DeserializeObject(Of DebtorsDebtItem)(itm.ItemInfo)
@@ -323,7 +323,7 @@ Public Class PersonalItemPage
         If totalPrice = 0 Then Exit Sub
 
         If Common.Alert.YesNo(Nothing, "Зарегистрировать доход от продажи объекта?") Then
-            CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PP_take_money_for_sold_obj, Nothing)
+            CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.KMSoldCreateIncome, Nothing)
             Dim bridge As New CreditorClaims.SaleObjectKmBridge()
             ' The item id becomes the link to the account record. That is how later lookups by
             ' item id find this income.
@@ -486,7 +486,7 @@ Public Class PersonalItemPage
     ''' is kept.
     ''' </summary>
     Public Function OpenReasonForExcluded(reason As String) As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.PersonalItem.IExternalPersonalItem.OpenReasonForExcluded
-        CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.PPExclusionFromIgReason, Nothing)
+        CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.ReasonExcludedFromKM, Nothing)
         Dim form = New FormReasonForObjectExclusion(reason, AMAState.ManProcId)
         If form.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             Return form.ReasonForExclusion
@@ -812,7 +812,7 @@ Public Class PersonalItemPage
                 itemList.Add(New AttachedFile2(GetAttacedFilesPath, file.FileName))
             Next
 
-            CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.IP_item_add_file, Nothing)
+            CType(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(DMStatisticSections.AttachFilePersonalProperty, Nothing)
             SendAddFileEvent()
 
             Return JsonConvert.SerializeObject(itemList)

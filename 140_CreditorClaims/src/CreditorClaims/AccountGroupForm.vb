@@ -92,7 +92,7 @@ Public Class AccountGroupForm
     ''' </summary>
     Private Sub AccountGroupForm_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         SendProcedureAnalytics()
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.AccountGroup, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateAccountGroup, Nothing)
     End Sub
 
     Public Sub SendProcedureAnalytics()

@@ -177,7 +177,7 @@ Namespace CreditorClaims
 				BO.AccountBO.UpdateAllLinkedTransactionsReportVisibility(m_DOfficeDealsId, cbInReport.Checked, Nothing)
 
 				If bNew Then
-					CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Account, Nothing)
+					CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateAccountGroup, Nothing)
 				End If
 			Catch ex As Exception
 				Alert.ShowErrorBox(ex)

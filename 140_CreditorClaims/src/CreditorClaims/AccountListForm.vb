@@ -342,7 +342,7 @@ Namespace CreditorClaims
                     ' Every toggle is saved immediately. Statistics are sent only when the flag is
                     ' turned on.
                     AccountBO.UpdateShowInAccountingSummary(GetRow, Nothing)
-                    If Value Then Interop.Datamart.DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, Interop.Datamart.DMStatisticSections.FlagForRegisterOperation)
+                    If Value Then Interop.Datamart.DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, Interop.Datamart.DMStatisticSections.SetCheckBoxIsShowInAccountingSummary)
                 End Set
             End Property
 

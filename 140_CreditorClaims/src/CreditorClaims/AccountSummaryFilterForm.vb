@@ -279,7 +279,7 @@ Public Class AccountSummaryFilterForm
 
     Interop.Datamart.DMStatisticSender.Instance.SendStatistic(
           String.Empty, String.Empty, String.Empty,
-          Interop.Datamart.DMStatisticSections.ПроцедураБанкротстваДенежныеОперации)
+          Interop.Datamart.DMStatisticSections.ClickByLinkOnFormAccountSummaryGridFilter)
   End Sub
 
 End Class

@@ -412,7 +412,7 @@ Partial Public Class AccountTransactionForm
         ' are sent.
         If rslt IsNot Nothing Then
             _selectionList = rslt
-            DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection, _manProcId, DMStatisticSections.Deposit)
+            DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection, _manProcId, DMStatisticSections.FormSelectionCollateralPropertySaveClick)
             linkMortgagedProperty.Text = SelectionCollateralPropertyController.GetLinkTextBySelected(GetSelectionList)
         End If
     End Sub

@@ -122,7 +122,7 @@ Partial Public Class AccountTransactionForm
       ' opens.
       If dialogBtns = CustomMessageBox.CustomButtonResult.Btn1 Then
          DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId,
-                                                      DMStatisticSections.DependentsInfo_ManagerProps_Button, Nothing)
+                                                      DMStatisticSections.OpenDebtorPhysicalTabFromDependentWarning, Nothing)
 
          Dim dependentsResult As DialogResult
 

@@ -515,7 +515,7 @@ Partial Public Class AccountTransactionForm
             End If
 
             If Not _isFileLoaded AndAlso cbMortgagedProperty.Checked Then
-                Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, Interop.Datamart.DMStatisticSections.StatisticMortgagedProperty, _dbTransaction)
+                Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, Interop.Datamart.DMStatisticSections.FormAccountTransactionPropsMortgagedPropertyChecked, _dbTransaction)
             End If
 
             ' Set before commit. From here on OnTransactionFieldChanged treats the form as editing

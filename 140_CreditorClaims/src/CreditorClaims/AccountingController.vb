@@ -1020,7 +1020,7 @@ Public Class AccountingController
         'Удаляем операции по счетам
         BO.AccountTransactionBO.Delete(ListDeletedTransactions.ToArray, Nothing)
         ' Отправляем статистику по удалению
-        DirectCast(CObj(AMABaseController.Instance), MainController).DoSendStatisticToDatamart(DMStatisticSections.DeleteAccountTransaction, Nothing)
+        DirectCast(CObj(AMABaseController.Instance), MainController).DoSendStatisticToDatamart(DMStatisticSections.DeleteAccountTransactions, Nothing)
 
         'Обновление дебиторской задолженности
         If DebtorSummDSOrigin.HasChanges Then
@@ -1148,7 +1148,7 @@ Public Class AccountingController
 
     Private Sub DocCommandsBudget()
         ' The statistic is sent on opening, whether or not the budget is saved.
-        DirectCast(CObj(AMABaseController.Instance), MainController).DoSendStatisticToDatamart(DMStatisticSections.AccountingBudget, Nothing)
+        DirectCast(CObj(AMABaseController.Instance), MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenBudgetForm, Nothing)
 
         Using frm As New BudgetForm(Me.AMAState.ManProcId)
             If frm.ShowDialog(Me.AMAState.MainForm) = Windows.Forms.DialogResult.OK Then

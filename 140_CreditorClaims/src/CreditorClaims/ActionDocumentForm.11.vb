@@ -271,7 +271,7 @@ Partial Public Class ActionDocumentForm
         LogsController.AddInfoToLogAboutGenerationDocument(_managerProcedureId, _projectGroupId, GetSelectedDocument.name, file, GetSelectedDocument.document_id, _
                                                             Logs.ActionType.Created, Logs.SectionType.Document, "Document")
 
-        SendDatamartStatistic(DMStatisticSections.CreateServiceDocument)
+        SendDatamartStatistic(DMStatisticSections.FormActionPropsGenerateDocumentFromOpenXML)
     End Sub
 
     Private Shared Sub SendDatamartStatistic(section As Interop.Datamart.DMStatisticSections)
@@ -355,11 +355,11 @@ Partial Public Class ActionDocumentForm
             End If
 
             If _isReportReady Then
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentTechnicalReport, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormActionPropsSetPostalAddressAndOpenDocument, Nothing)
             End If
 
             If _emailChanged Then
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentOperationalReport, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormActionPropsSetContactEmailAndOpenDocument, Nothing)
             End If
 
             If HasPropsOne Then

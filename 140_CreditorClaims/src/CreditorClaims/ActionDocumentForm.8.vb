@@ -302,7 +302,7 @@ Partial Public Class ActionDocumentForm
                ContinueReasonNote = String.Format("Выбрано: {0} {1}", ocontinueReason.SelectedReasonCount, StringUtils.GetNumEnding(ocontinueReason.SelectedReasonCount, New String() {"причина", "причины", "причин"}))
             End If
             v.Cells("value").Value = ContinueReasonNote
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CheckContinueProcedure, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SelectReasonToProcedureContinue, Nothing)
          End If
       ElseIf sdataname = "spouse.info" Then
          Dim SpService As New SpouseSelectForm(_managerProcedureId)

@@ -36,7 +36,7 @@ Partial Public Class ActionDocumentForm
         Dim requestForm As New RequestSelectForm(_managerProcedureId, _mailOutRecord)
         Dim isGroupSeven As Boolean = IsCurrentItemInGroupSeven()
         If isGroupSeven Then
-            SendDatamartStatistic(DMStatisticSections.Рекомендации_ОткрытиеВыбораЗапроса)
+            SendDatamartStatistic(DMStatisticSections.FormActionProps_ХодатайствоОбИстребованииДоказательствУТретьихЛиц_ДанныеИзЗапроса_Выбрать)
         End If
 
         ' Cancel changes nothing. OK without a selected row blanks only the three request fields;
@@ -44,7 +44,7 @@ Partial Public Class ActionDocumentForm
         If requestForm.ShowDialog(Me) = DialogResult.OK Then
             If requestForm.SelectedRow IsNot Nothing Then
                 If isGroupSeven Then
-                    SendDatamartStatistic(DMStatisticSections.Рекомендации_ВыборЗапроса)
+                    SendDatamartStatistic(DMStatisticSections.ХодатайствоОбИстребованииДоказательствУТретьихЛиц_ДанныеИзЗапроса_OK)
                 End If
                 _isRecommendationSet = True
                 _mailOutRecord = requestForm.SelectedRow
@@ -175,18 +175,18 @@ Partial Public Class ActionDocumentForm
                     _contextObjectId)
 
                 Dim sm As MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
-                sm.DoSendStatisticToDatamart(DMStatisticSections.РД_ОткрытьДокументИзАрхиваДокументов, Nothing)
+                sm.DoSendStatisticToDatamart(DMStatisticSections.OpenDocumentFromArchive, Nothing)
                 Dim days As Long = GetArchiveAgeDays(genID)
 
                 ' Buckets are 0 to 30 days, 31 to 180, and over 180. An unknown age, returned as
                 ' 0, counts as under a month.
                 If days <= 30 Then
-                    sm.DoSendStatisticToDatamart(DMStatisticSections.ОткрытиеДокумента_ИзАрхиваДокументов_МенееМесяца, Nothing)
+                    sm.DoSendStatisticToDatamart(DMStatisticSections.OpenDocumentFromArchiveLess30Days, Nothing)
 
                 ElseIf days > 30 AndAlso days <= 180 Then
-                    sm.DoSendStatisticToDatamart(DMStatisticSections.ОткрытиеДокумента_ИзАрхиваДокументов_МенееПолугода, Nothing)
+                    sm.DoSendStatisticToDatamart(DMStatisticSections.OpenDocumentFromArchiveLess180Days, Nothing)
                 Else
-                    sm.DoSendStatisticToDatamart(DMStatisticSections.ОткрытиеДокумента_ИзАрхиваДокументов_БолееПолугода, Nothing)
+                    sm.DoSendStatisticToDatamart(DMStatisticSections.OpenDocumentFromArchiveMore180Days, Nothing)
 
                 End If
             End If

@@ -555,7 +555,7 @@ Public Class ActionLogForm
             cmbProcedure.Items.Add(ReturnInfoText(RowProcedure))
         Next
 
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.dmSectionJournalFromJournal, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormUserActionsLogOpen, Nothing)
         ' FillGridAction runs at 1040, again inside ClearFilter and again inside ColumnSort, so
         ' loading the form queries the log three times.
         ClearFilter(Nothing, Nothing)
@@ -588,7 +588,7 @@ Public Class ActionLogForm
 
     Private Sub ExportToExcel(ByVal sender As Object, ByVal e As EventArgs) Handles btnExportExcel.Click
         Dim formStat = TryCast(AMABaseController.Instance, MainController)
-        formStat?.DoSendStatisticToDatamart(DMStatisticSections.dmSectionOpenRecordFromJournal, Nothing)
+        formStat?.DoSendStatisticToDatamart(DMStatisticSections.FormActionLogExportExcel, Nothing)
         Dim actionProcedureDao As New UserActionProcedureDAO
         Dim Rows = (New UserActionLogController(Me, actionProcedureDao)).OpenForm
         If Rows.Count <> 0 Then

@@ -256,7 +256,7 @@ Public Class AmountDistributionForm
         item = DirectCast(cmbDebtorAccount.SelectedItem, AccountOption)
         'Проверяем, был ли выбран основной счет
         If item.DebtorAccount Is Nothing OrElse item.DebtorAccount.account_type <> 1 Then
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dms_DebtorAccounts_PayMainAccount, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ClaimDistributeNotMainAccount, Nothing)
         End If
     End Sub
     'Добавляет в коллекцию истории погашения "Чужие" записи в этой очереди

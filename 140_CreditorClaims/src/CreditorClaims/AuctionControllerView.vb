@@ -46,7 +46,7 @@ Public Class AuctionContentView
             Me._browser.Visible = True
             Me._browser.Navigate(PathHelper.BiddingHtmlPath)
             ' A statistic record is sent on every successful load of this view.
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SMS_Uvedomleniya_vidacha, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenOldAuction, Nothing)
             InitToolbar()
 
 

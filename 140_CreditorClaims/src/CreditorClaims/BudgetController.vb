@@ -150,7 +150,7 @@ Public Class BudgetController
                         IsCalc = True
 
                         CalcThread.RunWorkerAsync()
-                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dsfmCalcBudget, Nothing)
+                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CalculateBudget, Nothing)
                     ' This command only applies the summary totals. The full item recalculation
                     ' runs only through CalcRealExpense on the worker thread.
                     Case "ReCalcSumm"

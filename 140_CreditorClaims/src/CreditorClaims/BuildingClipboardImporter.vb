@@ -125,7 +125,7 @@ Public Class BuildingClipboardImporter
                 Dim updateList = RegistryImporter.ImportRegistry(realEstates, AMAState.ManProcId, managerProcInfo)
 
                 ' Statistics are sent on every completed import, even when nothing was updated.
-                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, AMAState.ManProcId, DMStatisticSections.BuildingRegisterCopy, Nothing)
+                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, AMAState.ManProcId, DMStatisticSections.ImportBuildingCreditorClaimsFromClipboard, Nothing)
                 Log.Info("Импорт РЖП из буфера обмена закончен. Обновление грида")
                 If updateList.Count > 0 Then
                     UpdateCreditorsSums(updateList)

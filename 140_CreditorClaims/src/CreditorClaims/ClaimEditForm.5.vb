@@ -288,7 +288,7 @@ Partial Public Class ClaimEditForm
                 ' _creditorRegistry2 is missing, has no claims, or its first claim is not
                 ' mortgaged.
                 If _creditorRegistry2 Is Nothing OrElse _creditorRegistry2.CreditorClaim.Count <= 0 OrElse Not _creditorRegistry2.CreditorClaim(0).is_mortgaged_property Then
-                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _creditorId, DMStatisticSections.MortgagedPropertyClaim, Nothing)
+                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _creditorId, DMStatisticSections.FormCurCreditorClaimPropsMortgagedPropertyChecked, Nothing)
                 End If
             End If
             If GetClaimRow IsNot Nothing AndAlso GetClaimRow.dont_take_in_mass_repayment Then
@@ -297,7 +297,7 @@ Partial Public Class ClaimEditForm
                 ' not excluded) OrElse IsNew. A new claim with the flag set always sends the
                 ' statistic, even when _creditorRegistry2 is Nothing.
                 If firstClaim IsNot Nothing AndAlso Not firstClaim.dont_take_in_mass_repayment OrElse IsNew Then
-                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _creditorId, DMStatisticSections.DontTakeInMassRepayment, Nothing)
+                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _creditorId, DMStatisticSections.CurrentCreditorClaimNotTakeIntoAccountInMassRepayment, Nothing)
                 End If
             End If
         Catch ex As Exception
@@ -480,7 +480,7 @@ Partial Public Class ClaimEditForm
         Dim selected As List(Of SelectionInfo) = CType(SelectionCollateralPropertyController.OpenFormSelectionCollateralProperty(GetSelectionList, Me), List(Of SelectionInfo))
         If selected IsNot Nothing Then
             _selectionList = selected
-            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _creditorId, DMStatisticSections.SelectionCollateralProperty, Nothing)
+            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _creditorId, DMStatisticSections.FormSelectionCollateralPropertySaveClick, Nothing)
             linkMortgagedProperty.Text = SelectionCollateralPropertyController.GetLinkTextBySelected(GetSelectionList)
         End If
     End Sub

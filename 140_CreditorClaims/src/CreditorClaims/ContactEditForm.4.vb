@@ -565,7 +565,7 @@ Partial Public Class ContactEditForm
             End If
         End If
 
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Statistic_EGRULClick, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.BtnCompanyInformation, Nothing)
     End Sub
 
     ''' <summary>

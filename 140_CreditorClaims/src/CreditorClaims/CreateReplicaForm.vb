@@ -160,7 +160,7 @@ Public Class CreateReplicaForm
             Dim formDownload As New OfflineAgreementForm
             ' If the agreement is declined, the page does not change and nothing is started.
             If formDownload.ShowDialog(Owner) = DialogResult.OK Then
-                DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.CreateOfflineDatabase)
+                DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.OfflineDatabase)
                 ' UpdatePage runs before the Select, so _currentStep already holds the new index.
                 ' Case 1 means the saving page was just shown.
                 UpdatePage(mPageIndex)

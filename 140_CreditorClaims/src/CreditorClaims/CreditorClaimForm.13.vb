@@ -283,7 +283,7 @@ Partial Public Class CreditorClaimForm
         End If
 
         ' The statistic is sent whether or not the edit window returned a result.
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenAccountTransactionFromCreditorAcc, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenFormTransactionPropsFromClaimPropsByLink, Nothing)
     End Sub
 
     Private Sub SendDatamartStatistic(section As DMStatisticSections)

@@ -479,7 +479,7 @@ Namespace CreditorClaims
                 appController.DoSendStatisticToDatamart(DMStatisticSections.CreditorClaims, Nothing)
                 ' FormMode 50 is also counted as a pawn certificate.
                 If FormMode = 50 Then
-                    appController.DoSendStatisticToDatamart(DMStatisticSections.PawnCertificates, Nothing)
+                    appController.DoSendStatisticToDatamart(DMStatisticSections.CreditorClaimPawnTab, Nothing)
                 End If
 
                 ClaimId = cl.claim_id

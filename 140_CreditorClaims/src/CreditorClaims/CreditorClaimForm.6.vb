@@ -31,7 +31,7 @@ Namespace CreditorClaims
             ' nothing.
             If sendStatistic AndAlso Not claimRow.is_denied AndAlso Me.cbIsDenied.Checked Then
 
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.manproc_claimdenied, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DeniedInclusionInRegister, Nothing)
 
             End If
 

@@ -120,7 +120,7 @@ Partial Public Class CreditorClaimForm
 		If dlgHistory.ShowDialog = DialogResult.OK Then
 			' Only a new record sends a statistic and takes its id from the dialog.
 			If historyId = Guid.Empty Then
-				DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DMCreditorRegistryHistory, Nothing)
+				DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CreateCreditorClaimHistory, Nothing)
 
 				historyId = dlgHistory.HistoryId
 			End If
@@ -408,7 +408,7 @@ Partial Public Class CreditorClaimForm
 			End With
 			lstCoOwners.SelectedIndex = lstCoOwners.Items.Count - 1
 
-			DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DMCreditorRegistryOther, Nothing)
+			DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.AddCoOwner, Nothing)
 		End If
 	End Sub
 #End Region

@@ -546,7 +546,7 @@ Partial Public Class CreditorClaimForm2
             If cbInclude.Checked AndAlso _originalDataSet.CreditorRegistry.Count > 0 Then
                 CreditorRegistryBO.Update(_registryData.CreditorRegistry(0), _originalDataSet.CreditorRegistry(0), False, _registryData)
             End If
-            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CreditorClaimAdd, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CreateCreditorClaim, Nothing)
         ElseIf hasGroup Then
             CreditorClaimBO.UpdateForCoOwners(claimFilter.Claim, _originalDataSet.CreditorClaim(0), chkCreateArch.Checked, _registryData, Nothing, True)
         Else

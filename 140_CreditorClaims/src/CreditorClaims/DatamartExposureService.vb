@@ -69,17 +69,17 @@ Namespace CreditorClaims
 						' dm_Submit. The sending order is ToAll, then ToPro, then Submit.
 						If Not editResult.Recepients.Empty() Then
 							If editResult.Recepients.ToAll Then
-								baseBiddingController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dm_SendToAll, Nothing)
+								baseBiddingController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.KMBiddingPrepareSetAllRecepients, Nothing)
 							End If
 
 							If editResult.Recepients.ToSelectedPro AndAlso
 							   editResult.Recepients.SelectedPro IsNot Nothing AndAlso editResult.Recepients.SelectedPro.Count >
 							   0 Then
-								baseBiddingController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dm_SendToPro, Nothing)
+								baseBiddingController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.KMBiddingPrepareSetProRecepients, Nothing)
 							End If
 						End If
 
-						baseBiddingController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dm_Submit, Nothing)
+						baseBiddingController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.KMBiddingPrepareOKButtonClick, Nothing)
 						If editResult.IsSelectedAllObjects Then
 							' When the form reports that all objects were chosen, the selection is
 							' replaced by every row in the grid. Those rows are then filtered
@@ -93,7 +93,7 @@ Namespace CreditorClaims
 						End If
 
 						If ShowConfirmDialog(workspace.MainForm, editResult.Recepients, itemForBidding) Then
-							baseBiddingController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dm_Apply, Nothing)
+							baseBiddingController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.KMBiddingPrepareConfirmClick, Nothing)
 							' Recipients are saved before the mode check, so they are stored even
 							' in local database mode, where the transfer itself is skipped.
 							UpdateRecipients(itemForBidding, editResult.Recepients, workspace.ManProcId)

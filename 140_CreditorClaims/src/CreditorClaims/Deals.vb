@@ -412,7 +412,7 @@ Namespace CreditorClaims
                 Dim reports As New ActionDocumentForm(Me.AMAState.ManProcId, fictuousDocumentgroupValue.action_id, fictuousDocumentgroupValue.document_id, m_Troller, True, Nothing, Nothing, "")
                 ' Statistics are sent before the dialog opens, whether or not a document is
                 ' produced.
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Development, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDeveloperMeeting, Nothing)
 
                 ' The form is disposed once the modal dialog closes.
                 Using (reports)
@@ -677,15 +677,15 @@ Namespace CreditorClaims
         ''' Отправка статистики о том, что был добавлен сканированный документ паспорта
         ''' </summary>
         Public Sub SendStatisticsAddPassport() Implements IDebtorDocScanBridge.SendStatisticsAddPassport
-            SendStatistic(DMStatisticSections.AddScanPassport)
+            SendStatistic(DMStatisticSections.AddDebtorPassportDocument)
         End Sub
 
         Public Sub SendStatisticsAddINN() Implements IDebtorDocScanBridge.SendStatisticsAddINN
-            SendStatistic(DMStatisticSections.DMS_ADD_INN)
+            SendStatistic(DMStatisticSections.DebtorAddINNScan)
         End Sub
 
         Public Sub SendStatisticsAddSNILS() Implements IDebtorDocScanBridge.SendStatisticsAddSNILS
-            SendStatistic(DMStatisticSections.DMS_ADD_SNILS)
+            SendStatistic(DMStatisticSections.DebtorAddSNILSScan)
         End Sub
 
         ''' <summary>

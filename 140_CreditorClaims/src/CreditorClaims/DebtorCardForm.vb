@@ -330,7 +330,7 @@ Public Class DebtorCardForm
     End Function
 
     Public Sub OnCardStateChanged() Implements IExternalDebtorCard.OnCardStateChanged
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.debtor_edited, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FormDebtorBankCardCardStateChanged, Nothing)
     End Sub
 End Class
 End Namespace

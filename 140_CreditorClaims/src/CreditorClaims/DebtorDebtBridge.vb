@@ -269,11 +269,11 @@ Namespace CreditorClaims
         End Sub
 
         Public Sub SendStatisticsToDatamartSpecifyRepaidSum() Implements IDebtorDebtBridge.SendStatisticsToDatamartSpecifyRepaidSum
-            SendStatisticsToDatamart(Interop.Datamart.DMStatisticSections.DebitorIncomeEdit)
+            SendStatisticsToDatamart(Interop.Datamart.DMStatisticSections.DebtorDebtSpecifyRepaidSum)
         End Sub
 
         Public Sub SendStatisticsToDatamartAddRepayment() Implements IDebtorDebtBridge.SendStatisticsToDatamartAddRepayment
-            SendStatisticsToDatamart(Interop.Datamart.DMStatisticSections.DebitorIncomeCreate)
+            SendStatisticsToDatamart(Interop.Datamart.DMStatisticSections.DebtorDebtAddRepayment)
         End Sub
 
         ''' <summary>
@@ -281,15 +281,15 @@ Namespace CreditorClaims
         ''' reference.
         ''' </summary>
         Private Sub SendStatisticsToDatamartAddIncome() Implements IDebtorDebtBridge.SendStatisticsToDatamartAddIncome
-            SendStatisticsToDatamart(Interop.Datamart.DMStatisticSections.DebitorDebtAddIncome)
+            SendStatisticsToDatamart(Interop.Datamart.DMStatisticSections.DebtorDebtAddIncome)
         End Sub
 
         Private Sub SendStatisticsToDatamartSaveSelectedIncome() Implements IDebtorDebtBridge.SendStatisticsToDatamartSaveSelectedIncome
-            SendStatisticsToDatamart(Interop.Datamart.DMStatisticSections.DebitorIncomeAddSelected)
+            SendStatisticsToDatamart(Interop.Datamart.DMStatisticSections.DebtorDebtSaveSelectedIncome)
         End Sub
 
         Private Sub SendStatisticsToDatamartAddPhoto() Implements IDebtorDebtBridge.SendStatisticsToDatamartAddPhoto
-            SendStatisticsToDatamart(Interop.Datamart.DMStatisticSections.DebitorDebtAddResult)
+            SendStatisticsToDatamart(Interop.Datamart.DMStatisticSections.DebtorDebtAddPhoto)
         End Sub
 
         ''' <summary>

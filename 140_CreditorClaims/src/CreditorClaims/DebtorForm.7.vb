@@ -426,14 +426,14 @@ Namespace CreditorClaims
 
             Dim controller As MainController = DirectCast(AMABaseController.Instance, MainController)
             If OBVEVO.Common.Settings.Instance.UseOldPacketRequest Then
-                controller.DoSendStatisticToDatamart(DMStatisticSections.PacketOfSpousesAndWards, Nothing)
+                controller.DoSendStatisticToDatamart(DMStatisticSections.SpousePacketRequest, Nothing)
                 Dim spouseForm As New PacketRequestForm(_debtorId2, _caseId, _debtorId, _managerProcedureId, PartyKind.Spouse, Nothing)
                 spouseForm.ShowDialog(Me)
             Else
                 Dim spousesPacketBridge = New PacketRequestBridge(WorkspaceState.CurrentManagerId, Me.AMAState.DebtorID, Me.AMAState.ManProcId, Me.AMAState.ProcedureID, Me.AMAState.MainForm)
 
                 Dim bridge As UnionPacketRequestExternal = DirectCast(PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, spousesPacketBridge, Nothing, True), UnionPacketRequestExternal)
-                controller.DoSendStatisticToDatamart(DMStatisticSections.SpousesAndRelativesPackageRequest, Nothing)
+                controller.DoSendStatisticToDatamart(DMStatisticSections.UnionPacketRequest, Nothing)
 
                 Using unionFrm = New UnionPacketRequestForm(bridge, PathHelper.FormsPath, PacketRequestKind.SpousesPackage)
                     ' The host gets the dialog as its owner before it is shown. Using disposes the

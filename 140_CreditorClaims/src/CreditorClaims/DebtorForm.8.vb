@@ -888,7 +888,7 @@ Partial Public Class DebtorForm
                 Dim snils = firstRow.snils
 
 
-                DMStatisticSender.Instance.SendStatistic(inn, ognip, snils, DMStatisticSections.stsDebtor_HeirPropsSave)
+                DMStatisticSender.Instance.SendStatistic(inn, ognip, snils, DMStatisticSections.FormDebtorHeirPropsClickSave)
 
             End If
 

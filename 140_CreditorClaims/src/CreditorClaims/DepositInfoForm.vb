@@ -102,7 +102,7 @@ Public Class DepositInfoForm
                 _depositInfo.ReciveDate = Date.MinValue
             End If
         End If
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ProceedingReportLightSaveInfoDeposit, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SaveDeposit, Nothing)
         ManagerProcedureBO.UpdateInfoAboutDeposit(_depositInfoId, JsonConvert.SerializeObject(_depositInfo), Nothing)
         DialogResult = Windows.Forms.DialogResult.OK
         Close()
@@ -171,7 +171,7 @@ Public Class DepositInfoForm
         toolTipForBtnDoc.Active = False
         toolTipForBtnDoc.Hide(Me)
         toolTipForBtnDoc.Dispose()
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ProceedingReportLightSaveInfoDeposit, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SaveDeposit, Nothing)
         Dim DocId As Guid = New Guid("{0000297A-0000-0000-0000-000000000000}")
         ' ManagerProcedureType103_13 uses the first document id; every other procedure type uses
         ' the second.

@@ -196,7 +196,7 @@ Namespace CreditorClaims
 
                 SaveProps()
                 ' Datamart statistics are sent only for newly created records.
-                If m_Id = Guid.Empty Then CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmsDeptorProperty, Nothing)
+                If m_Id = Guid.Empty Then CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CreatePersonalItem, Nothing)
             Catch ex As Exception
                 Alert.ShowErrorBox(ex)
                 ' btnOk has DialogResult OK, so resetting to None keeps the dialog open after an

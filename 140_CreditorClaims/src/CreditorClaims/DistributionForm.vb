@@ -401,7 +401,7 @@ Public Class DistributionForm
         ' The statistic is sent for the cash desk choice, which has no debtor account, and for
         ' every account type except 1.
         If selectedDebtorAccount.DebtorAccount Is Nothing OrElse selectedDebtorAccount.DebtorAccount.account_type <> 1 Then
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.аudit_registr_claim, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ClaimDistributeNotMainAccount, Nothing)
         End If
 
     End Sub

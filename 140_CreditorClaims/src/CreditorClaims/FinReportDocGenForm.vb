@@ -137,7 +137,7 @@ Public Partial Class FinReportDocGenForm
             ' CallDocumentGeneration catches its own errors, so both statistics are sent even when
             ' generation fails.
             If extDate.Date <> Date.Now.Date Then
-                _amabasecontroller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dsNotCurrentDateReportGenerate, Nothing)
+                _amabasecontroller.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FormManagerFinReportDocGenGenerateDocOnAnotherDate, Nothing)
             End If
         Else
             ' None keeps the modal dialog open for correction.

@@ -202,7 +202,7 @@ Partial Public Class FormManagerProps
     Private Sub OpenInstructionAndSendStatistics(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles linkSignAddHelp.LinkClicked
         Dim linkInstructionHelp As String = Interop.Instruction.InstructionUrlHelper.GetUrl(Interop.Instruction.InstructionUrlIds.ManagerMagick)
         OpenUrl(linkInstructionHelp)
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmOpenedInstruction_BlockMagick, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.OpenManagerSignInstruction, Nothing)
     End Sub
 
     Private Sub SendDocumentsStatistic()
@@ -225,7 +225,7 @@ Partial Public Class FormManagerProps
             ClearSignature()
         Else
             BrowseSignatureFile()
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dmimg_sign, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.LoadManagerSignImage, Nothing)
         End If
     End Sub
 

@@ -375,7 +375,7 @@ Partial Public Class FormProperties
             ' off to on against the stored value.
             If Not Settings.Instance.AConsiderTransferAccountTransactionsInTotalSum AndAlso _
                     Me.cbConsiderTransferAccountTransactionInTotalSum.Checked Then
-                Me.SendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CheckConsiderTransferAccountTransactionInTotalSum)
+                Me.SendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FormPropertiesConsiderTransfersInTotalSums)
             End If
             Settings.Instance.AConsiderTransferAccountTransactionsInTotalSum = Me.cbConsiderTransferAccountTransactionInTotalSum.Checked
             Settings.Instance.AShowInitialSaldo = Me.cbShowInitialSaldo.Checked
@@ -396,7 +396,7 @@ Partial Public Class FormProperties
     ''' </summary>
     Private Sub SaveOccurenseIsGroupObjectsKM()
         If Settings.Instance.AGroupObjectsKM AndAlso Not Me.cbGroupObjectsKM.Checked Then
-            Me.SendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FormPropertiesClickOnCheckboxGroupObjectsKM)
+            Me.SendStatisticToDatamart(Interop.Datamart.DMStatisticSections.UncheckingCheckboxObjectsBankruptcyEstateOneGroup)
         End If
     End Sub
 
@@ -495,7 +495,7 @@ Partial Public Class FormProperties
     ''' </summary>
     Private Sub cbShowProcedureContinueHistory_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Me.cbShowProcedureContinueHistory.Checked Then
-            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.TurnOnOptionShowProcedureContinueHistory, Nothing)
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FormPropertiesShowProcedureContinueHistoryChecked, Nothing)
         End If
     End Sub
 

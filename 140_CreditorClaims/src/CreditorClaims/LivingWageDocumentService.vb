@@ -60,7 +60,7 @@ Public Class LivingWageDocumentService
 
 	Public Sub GeneratePermissonFundDoc(html As String, saveSettings As SaveToPathPermissionFund, Optional progress As Action(Of String) = Nothing) Implements IMassiveRepaymentBridge.GeneratePermissonFundDoc
 		Dim htmlPath As String = String.Empty
-		Interop.Datamart.DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, Interop.Datamart.DMStatisticSections.Creditor_IPManagement)
+		Interop.Datamart.DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, Interop.Datamart.DMStatisticSections.PermissionFundGeneration)
 		Try
 			progress?.Invoke("Начинаем генерацию документа ""Разрешение о снятии ДС""")
 			Dim fileName As String = GetDocumentFileName()
@@ -142,7 +142,7 @@ Public Class LivingWageDocumentService
     ''' unknown transfer kind throw instead.
     ''' </summary>
     Public Function CreateRepayment(info As DebtorLivingWageInfo) As String Implements IMassiveRepaymentBridge.CreateRepayment
-        Interop.Datamart.DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, Interop.Datamart.DMStatisticSections.LivingWages_CreateRepayment)
+        Interop.Datamart.DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, Interop.Datamart.DMStatisticSections.CreateRepaymentInMassiveRepayments)
         Dim accountDs As AccountDS = New AccountDS
         Dim transaction As AccountDS.AccountTransactionRow = AccountTransactionBO.NewAccountTransactionRow(accountDs)
         transaction.transaction_type = TransactionType.Outcome
@@ -195,7 +195,7 @@ Public Class LivingWageDocumentService
 
 	Public Function OpenDebtorProps(manProcId As Guid, signedManagerId As Guid, Optional groupTitle As String = Nothing, Optional owner As IWin32Window = Nothing) As DeptorDS.DeptorRow Implements IMassiveRepaymentBridge.OpenDebtorProps
 		If groupTitle = "DebtorReceivingPayments" Then
-			Interop.Datamart.DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, Interop.Datamart.DMStatisticSections.LivingWages_DebtorReceivingPayments)
+			Interop.Datamart.DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, Interop.Datamart.DMStatisticSections.OpenReceivingPaymentsTab)
 		End If
 		Dim form As DebtorForm = If(String.IsNullOrEmpty(groupTitle), New DebtorForm(manProcId), New DebtorForm(manProcId, groupTitle))
 		Dim result = form.ShowDialog(owner)

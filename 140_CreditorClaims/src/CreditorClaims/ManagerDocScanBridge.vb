@@ -70,21 +70,21 @@ Public Class ManagerDocScanBridge : Implements GARTARO.FileStore.Core.Interfaces
   ''' Отправляет статистику о добавлении сканов даннных паспорта
   ''' </summary>
   Public Sub SendStatisticsAddPassport() Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.SendStatisticsAddPassport
-    AddStatistic(Interop.Datamart.DMStatisticSections.ADD_SCAN_PROTOKOL_65)
+    AddStatistic(Interop.Datamart.DMStatisticSections.ManagerDocumentsAddPassport)
   End Sub
 
   ''' <summary>
   ''' Отправляет статистику о добавлении сканов в раздел ИНН
   ''' </summary>
   Public Sub SendStatisticsAddINN() Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.SendStatisticsAddINN
-    AddStatistic(Interop.Datamart.DMStatisticSections.ADD_SCAN_PROTOKOL_67)
+    AddStatistic(Interop.Datamart.DMStatisticSections.ManagerDocumentsAddINN)
   End Sub
 
   ''' <summary>
   ''' Отправляет статистику о добавлении сканов в раздел СНИЛС
   ''' </summary>
   Public Sub SendStatisticsAddSNILS() Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.SendStatisticsAddSNILS
-    AddStatistic(Interop.Datamart.DMStatisticSections.ADD_SCAN_PROTOKOL_66)
+    AddStatistic(Interop.Datamart.DMStatisticSections.ManagerDocumentsAddSNILS)
   End Sub
 
   ''' <summary>

@@ -247,7 +247,7 @@ Namespace ManagerProcedureForms
         Private Shared Sub SendUserProcedureStatistic(procedureTypeId As Guid)
             ' The statistic is sent only for user procedure types, with no payload.
             If DBCommon.IsUserProcedureType(procedureTypeId) Then
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.UserProcedureCreated, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RegisteringCustomProcedure, Nothing)
             End If
         End Sub
     End Class

@@ -62,18 +62,18 @@ Partial Public Class ManagerProcedureForm
             'Отрпавка статистики в дм
             Dim stats As MainController = DirectCast(AMABaseController.Instance, MainController)
             If (Not SkipIoStatistics AndAlso _generalTab.Manager.IsIOManager) Then
-                stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_KoordConstr, Nothing)
+                stats.DoSendStatisticToDatamart(DMStatisticSections.SetCheckboxIOAU, Nothing)
             End If
             ' Compares the stored row value with the tab selection, since the row has not yet been
             ' refilled from the tabs.
             If (_managerProcedureData.ManagerProcedure(0).beginFoundation <> 2) AndAlso (_generalTab.BeginFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) Then
-                stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_OrganiztionZasnovania, Nothing)
+                stats.DoSendStatisticToDatamart(DMStatisticSections.SelectResolutionBeginFoundationOnManProcProps, Nothing)
             End If
             If (_managerProcedureData.ManagerProcedure(0).appointFoundation <> 2) AndAlso (_generalTab.ManagerAssingFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) Then
-                stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_OrganiztionZasnovania2, Nothing)
+                stats.DoSendStatisticToDatamart(DMStatisticSections.SelectResolutionAppointFoundationOnManProcProps, Nothing)
             End If
             If (_managerProcedureData.ManagerProcedure(0).deceased_foundation <> 2) AndAlso (_generalTab.DeceasedFoundation.FoundationType = OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Resolution) Then
-                stats.DoSendStatisticToDatamart(DMStatisticSections.RM_Manager_OrganiztionZasnovania3, Nothing)
+                stats.DoSendStatisticToDatamart(DMStatisticSections.SelectResolutionDeceasedFoundationOnManProcProps, Nothing)
             End If
 
             ' Conversion to an RI retail sale is done entirely by MoveRItoUD and returns early, so
@@ -319,7 +319,7 @@ Partial Public Class ManagerProcedureForm
 
             If Not (ManagerProcedurePropsRow Is Nothing) Then
                 If Not ManagerProcedurePropsRow.Ismanager_emailNull() AndAlso Not String.IsNullOrEmpty(ManagerProcedurePropsRow.manager_email) Then
-                    stats.DoSendStatisticToDatamart(DMStatisticSections.RM_MailToManagerN, Nothing)
+                    stats.DoSendStatisticToDatamart(DMStatisticSections.FormManagerProcedurePropsSaveWithProcedureEmail, Nothing)
                 End If
             End If
 

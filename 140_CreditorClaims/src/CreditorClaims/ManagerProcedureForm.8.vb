@@ -148,13 +148,13 @@ Namespace ManagerProcedureForms
             If DBCommon.ProcedureForPhysical(_procedureId) AndAlso Not Settings.Instance.UseOldPacketRequest Then
                 Dim rp As New PacketRequestBridge(_managerId, _deptorId, _manProcId, _procedureId, Me)
                 Dim exp As GARTARO.PacketRequest.Forms.UnionPacketRequestExternal = GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, rp, Nothing, False)
-                du.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FillingPacketRequestCorrector, Nothing)
+                du.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.UnionPacketRequest, Nothing)
                 Using frm As New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(exp, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.KO)
                     rp.SetOwner(frm)
                     frm.ShowDialog(Me)
                 End Using
             Else
-                du.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.LetterOfGuarantees, Nothing)
+                du.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequest, Nothing)
                 If HasExtendedStatistics Then
                     du.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.LetterOfGuaranteesBankruptcyFoundation, Nothing)
                 End If

@@ -77,7 +77,7 @@ Namespace CreditorClaims
         Public Sub OpenInstruction() Implements OBVEVO.WebForms.Interfaces.IMassPaymentExternal.OpenInstruction
             Dim url = InstructionUrlHelper.GetUrl(InstructionUrlIds.MassRepayment)
             ExecuteUrlShell(url)
-            GetController.DoSendStatisticToDatamart(DMStatisticSections.UIOpenIntruction, Nothing)
+            GetController.DoSendStatisticToDatamart(DMStatisticSections.OpenMassRepaymentInstruction, Nothing)
         End Sub
 
         ''' <summary>
@@ -145,15 +145,15 @@ Namespace CreditorClaims
                 ' been saved without an exception.
                 _massPaymentBO.AddClaimPayments(MassRepaymentInfo, _procId)
 
-                Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.UIRapaymentsMadeAtDate, Nothing)
+                Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.CreateMassPayment, Nothing)
                 ' Only the date parts are compared. Any repayment date other than today, earlier
                 ' or later, sends the extra statistic.
                 If MassRepaymentInfo.RepaymentDate.Date <> Date.Now.Date Then
-                    Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.UIWillBepaymentsMade, Nothing)
+                    Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.MassRepaymentChangeDate, Nothing)
 
                 End If
                 If MassRepaymentInfo.CreatingOutcomeType = OBVEVO.Domain.MassPayment.MassPaymentCreatingOutcomeType.WithCommitOutcomeEvents Then
-                    Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.UIMySuccessfulVoiceInCM, Nothing)
+                    Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.SaveMassRepaymentWithConfirmedOutcomes, Nothing)
                 End If
 
                 SendToGoogleAnalitycs("Принять решение о погашении")
@@ -174,10 +174,10 @@ Namespace CreditorClaims
         Public Sub DoSendStatisticToDatamart(ByVal statisticSectionCode As Integer) Implements OBVEVO.WebForms.Interfaces.IMassPaymentExternal.DoSendStatisticToDatamart
 
             Select Case statisticSectionCode
-                Case DMStatisticSections.UIMassRepaymentOpenList
-                    Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.UIMassRepaymentOpenList, Nothing)
-                Case DMStatisticSections.UIMassRepaymentCalculated
-                    Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.UIMassRepaymentCalculated, Nothing)
+                Case DMStatisticSections.MassRepaymentClaimsAccountSelected
+                    Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.MassRepaymentClaimsAccountSelected, Nothing)
+                Case DMStatisticSections.MassRepaymentClaimsNotTakeIntoAccountInDistributionFunds
+                    Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.MassRepaymentClaimsNotTakeIntoAccountInDistributionFunds, Nothing)
             End Select
         End Sub
 

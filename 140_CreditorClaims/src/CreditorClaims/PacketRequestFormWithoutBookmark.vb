@@ -437,11 +437,11 @@ Partial Public Class PacketRequestForm
         Dim curViewModel = CType(AMABaseController.Instance, MainController)
         Select Case _requestGroup
             Case PartyKind.Debtor
-                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestDebtor, Nothing)
+                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequest, Nothing)
             Case PartyKind.Spouse
-                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestSpouse, Nothing)
+                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SpousePacketRequest, Nothing)
             Case PartyKind.Subsidiary
-                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestSubsidiary, Nothing)
+                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SubsidiaryPacketRequest, Nothing)
         End Select
     End Sub
 
@@ -492,11 +492,11 @@ Partial Public Class PacketRequestForm
         Dim curViewModel = CType(AMABaseController.Instance, MainController)
         Select Case _requestGroup
             Case PartyKind.Debtor
-                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestPrintDebtor, Nothing)
+                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestPrint, Nothing)
             Case PartyKind.Spouse
-                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestPrintSpouse, Nothing)
+                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SpousePacketRequestPrint, Nothing)
             Case PartyKind.Subsidiary
-                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestPrintSubsidiary,
+                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SubsidiaryPacketRequestPrint,
                                                        Nothing)
         End Select
 
@@ -1738,9 +1738,9 @@ Partial Public Class PacketRequestForm
             Case PartyKind.Debtor
                 curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestEdit, Nothing)
             Case PartyKind.Spouse
-                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestEditSpouse, Nothing)
+                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SpousePacketRequestEdit, Nothing)
             Case PartyKind.Subsidiary
-                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestEditSubsidiary, Nothing)
+                curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SubsidiaryPacketRequestEdit, Nothing)
         End Select
 
         Enabled = True
@@ -1965,12 +1965,12 @@ Partial Public Class PacketRequestForm
 
     Public Sub OnAttachSign() Implements IExternalPacketRequest.OnAttachSign
         Dim curViewModel = CType(AMABaseController.Instance, MainController)
-        curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestClickAttachSign, Nothing)
+        curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestAddManagerSignImage, Nothing)
     End Sub
 
     Public Sub OnAddCopyOfMarriageCertificate() Implements IExternalPacketRequest.OnAddCopyOfMarriageCertificate
         Dim curViewModel = CType(AMABaseController.Instance, MainController)
-        curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestClickAddCopyOfMarriageCertificate, Nothing)
+        curViewModel.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PacketRequestAddMarriageDocumentChecked, Nothing)
     End Sub
 
     ''' <summary>

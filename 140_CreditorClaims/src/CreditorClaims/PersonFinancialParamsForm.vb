@@ -85,7 +85,7 @@ Public Class PersonFinancialParamsForm
     ''' </summary>
     Public Sub SaveResults(finanalizResults As Результаты)
         Storage.StoreForManProcId(DB.g_Connection, mManProcId, finanalizResults)
-        DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, mManProcId, DMStatisticSections.FinanalizGenerated, Nothing)
+        DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, mManProcId, DMStatisticSections.PrintFinanaliz, Nothing)
     End Sub
 
 
@@ -257,7 +257,7 @@ Public Class PersonFinancialParamsForm
     End Function
 
     Public Sub OnCheckNotIncludedReport() Implements IExternalPersonParamsFinanaliz.OnCheckNotIncludedReport
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FinanalizNotIncludedReportCheck, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FACheckNotIncludedReport, Nothing)
     End Sub
 
     Private Sub ButtonOk_Click(sender As Object, e As EventArgs) Handles ButtonOk.Click
@@ -290,7 +290,7 @@ Public Class PersonFinancialParamsForm
         End If
 
         Dim baseController = CType(AMABaseController.Instance, MainController)
-        baseController.DoSendStatisticToDatamart(DMStatisticSections.FinanalizLegalEntity, Nothing)
+        baseController.DoSendStatisticToDatamart(DMStatisticSections.FADocForOrganizations, Nothing)
 
         ' DialogResult is set before Close so the caller sees OK rather than Cancel.
         DialogResult = DialogResult.OK

@@ -250,7 +250,7 @@ Public Class ProcedureRegistrar
                         report.DebtorId = cpi.Debtor.Id
                         report.IsRegisterFinished = True
                         If DBCommon.IsUserProcedureType(cpi.ProcedureType) Then
-                            SendStatisticToManDM(cpi, Interop.Datamart.DMStatisticSections.sentKMUserProcs)
+                            SendStatisticToManDM(cpi, Interop.Datamart.DMStatisticSections.RegisteringCustomProcedure)
                         End If
                 End Select
             End While

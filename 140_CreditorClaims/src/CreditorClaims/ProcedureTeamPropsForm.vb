@@ -809,7 +809,7 @@ Public Class ProcedureTeamPropsForm
             End If
 
             If Not manProcTeamRow.is_terminated AndAlso cbTerminated.Created Then
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ManagerTerminatedVoluntarily, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SetCheckboxIsTerminatedEarly, Nothing)
             End If
 
             Dim newContract1 As String = GetContractValue()
@@ -919,7 +919,7 @@ Public Class ProcedureTeamPropsForm
                 BO.ManagerProcedureTeamBO.Update(_dsManProcTeam)
             Else
                 BO.ManagerProcedureTeamBO.Create(_dsManProcTeam, Nothing)
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CuratorRegisterManagersTeam, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormManagerProcedureTeamCreateNew, Nothing)
             End If
             ' For a new record, the id is read from the row after Create and used to link the
             ' generated claims.

@@ -74,7 +74,7 @@ Public Class RegistryBuildingsParamsDialog
         End If
 
         If cbIsFund.Checked Then
-            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, Interop.Datamart.DMStatisticSections.registry_weigth, Nothing)
+            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, Interop.Datamart.DMStatisticSections.RegistryBuildingParamsIsFund, Nothing)
         End If
     End Sub
 

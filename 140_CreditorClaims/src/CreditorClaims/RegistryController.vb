@@ -343,7 +343,7 @@ Namespace CreditorClaims
 				progressForm.ShowDialog(MyBase.AMAState.MainForm)
 
 				' The statistic is sent only after the progress dialog closes.
-				SendStatistic(Interop.Datamart.DMStatisticSections.RegistryCurrentExportHistoryList)
+				SendStatistic(Interop.Datamart.DMStatisticSections.ExportCurrentCreditorClaimHistoriesInExcel)
 			End Using
 		End Sub
 

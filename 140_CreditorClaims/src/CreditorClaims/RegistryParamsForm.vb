@@ -210,10 +210,10 @@ Public Class RegistryParamsForm
 
             ' Statistics are sent once per OK, however many documents were produced.
             If byQueues OrElse cbOutOfRegistry.Checked OrElse cbPriorLiquidationQuota.Checked Then
-                _uiBase.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.RegistryGenerated, Nothing)
+                _uiBase.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrintRegistry, Nothing)
             End If
             If (byQueues OrElse cbOutOfRegistry.Checked OrElse cbPriorLiquidationQuota.Checked) AndAlso rbtnPdf.Checked Then
-                _uiBase.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ReportToPDF, Nothing)
+                _uiBase.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PrintRegistryPDF, Nothing)
             End If
         Catch ex As Exception
             Alert.ShowErrorBox(ex)

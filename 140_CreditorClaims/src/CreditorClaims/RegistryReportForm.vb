@@ -94,7 +94,7 @@ Namespace CreditorClaims
         End Sub
 
         Public Sub SendShownStatistics(sender As Object, e As EventArgs)
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DMSS_PREPARE_REGISTER_OF_CREDITORS_CLAIMS, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenFormFormationRegisterOfCreditorsClaims, Nothing)
         End Sub
 
         ''' <summary>

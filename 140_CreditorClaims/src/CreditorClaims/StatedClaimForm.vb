@@ -60,12 +60,12 @@ Public Class StatedClaimForm
         ' Statistics are sent on every save with this option, even if it was already stored.
         If Me.rbFeedbackSent.Checked Then
             Me.claimRow.review_sent = FeedbackSentCode
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dms_v6_Accounting_request_feedback, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ReviewToCreditorsClaim, Nothing)
         End If
 
         If Me.rbAnObjectionHasBeenSent.Checked Then
             Me.claimRow.review_sent = ObjectionSentCode
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.dms_v6_Accounting_request_objection, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ObjectionsToCreditorsClaim, Nothing)
         End If
 
         Dim amount As Decimal

@@ -143,7 +143,7 @@ Public Class SubsidiaryBridge : Implements ISubsidiaryBridge
     ''' Открытие Заявки в суд
     ''' </summary>
     Public Sub OpenPacketRequest(manProcId As Guid, owner As Form) Implements ISubsidiaryBridge.OpenPacketRequest
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenPacketRequestForm, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SubsidiaryPacketRequest, Nothing)
         Dim requestForm As New PacketRequestForm(manProcId, PartyKind.Subsidiary, Nothing)
         requestForm.ShowDialog(owner)
     End Sub

@@ -59,12 +59,12 @@ Public Class UserListForm
     Private Sub btnNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNew.Click
         Dim aBaseController As MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
         aBaseController.DoSendStatisticToDatamart( _
-                Interop.Datamart.DMStatisticSections.dsSettingsUserNew, Nothing)
+                Interop.Datamart.DMStatisticSections.FormUsersCreateNewUserClick, Nothing)
         Dim form As UserPropertiesForm = New UserPropertiesForm()
         If form.ShowDialog(Me) = DialogResult.OK Then
             ' The OK statistic is sent only when the dialog returns OK.
             aBaseController.DoSendStatisticToDatamart( _
-                    Interop.Datamart.DMStatisticSections.dsSettingsUserNewOK, Nothing)
+                    Interop.Datamart.DMStatisticSections.FormUsersNewUserSave, Nothing)
             m_LoadList()
         End If
 
@@ -89,7 +89,7 @@ Public Class UserListForm
             OBVEVO.Data.BO.UserBO.Delete(user_id)
             ' Sent only when Delete returned without an exception.
             CType([GALRIRIX].AMA.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart( _
-                    Interop.Datamart.DMStatisticSections.dsSettingsUserDelete, Nothing)
+                    Interop.Datamart.DMStatisticSections.FormUsersDeleteUser, Nothing)
         Catch ex As System.Exception
             OBVEVO.Common.Alert.ShowErrorBox(ex)
         End Try

@@ -289,7 +289,7 @@ Public Class WorkerPropertiesForm
                         ' when there is no procedure ID or it finds no row.
                         If New Guid() {DBCommon.GetGuid(ManagerProcedureType.ObservationNew), DBCommon.GetGuid(ManagerProcedureType.AbsentDebtorNew), _
                             DBCommon.GetGuid(ManagerProcedureType.ExternalManagementNew), DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedingsNew)}.Contains(mprowMngPr.procedure_id) Then
-                            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.am_worker, Nothing)
+                            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.WorkersCreate, Nothing)
                         End If
                     End If
                 End If

@@ -559,7 +559,7 @@ Public Class WorkerListForm
                                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew),
                                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor),
                                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)}.Contains(managerProcedureRow.procedure_id) Then
-                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.WorkersImportFromExcel, Nothing)
+                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.WorkersImport, Nothing)
                     End If
                 End If
             End If
@@ -749,7 +749,7 @@ Public Class WorkerListForm
         Dim assistant = RegisterWorkerClaimForm.CreateByProcedure(DBCommon.GetProcedureType(mngProc.procedure_id, Nothing),
                                                                   DeptorBO.IsBuilder(mngProc.deptor_id, Nothing))
         If assistant.ShowDialog(Me) = DialogResult.OK Then
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.AddWorkerClaimAssistant, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormWorkerRegisterClaim, Nothing)
             Dim vm = assistant.ViewModel
 
             ' The queue comes from whichever claim kind the assistant reports.

@@ -908,11 +908,11 @@ Public Class MailInPropsForm
         _newFiles.Clear()
         controller = CType(AMABaseController.Instance, MainController)
         If _isNew Then
-            controller.DoSendStatisticToDatamart(DMStatisticSections.MailIn, Nothing)
+            controller.DoSendStatisticToDatamart(DMStatisticSections.CreateMailIn, Nothing)
         End If
         ' Statistics are sent only when the other-data flag goes from off at load to on at save.
         If Not _initialOtherData AndAlso cbInReportOtherData.Checked Then
-            controller.DoSendStatisticToDatamart(DMStatisticSections.MailInOtherData, Nothing)
+            controller.DoSendStatisticToDatamart(DMStatisticSections.MailInOtherDataCheckBox, Nothing)
         End If
     End Sub
 
@@ -1092,7 +1092,7 @@ Public Class MailInPropsForm
                     _mailInRow.claim_id = claim.claim_id
                     MailInBO.Update(_mailDS, Nothing)
                 End If
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MailInCreditorClaim, Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MailInRequestBeIncludedInRCCSaveAndCreateClaimButton, Nothing)
                 Close()
         End Select
         Me.Hide()
@@ -1584,7 +1584,7 @@ Public Class MailInPropsForm
     Private Sub btnEVRONO_Click(sender As Object, e As EventArgs) Handles btnEVRONO.Click
         If lstItems.SelectedItem IsNot Nothing Then
             Dim controller = CType(AMABaseController.Instance, MainController)
-            controller?.DoSendStatisticToDatamart(DMStatisticSections.EvronoForm, Nothing)
+            controller?.DoSendStatisticToDatamart(DMStatisticSections.OpenFormEVRONOMailIn, Nothing)
             Dim item = CType(lstItems.SelectedItem, ItemListFile)
             If CInt(comboTypeRequest.SelectedValue) = 3 Then
                 Try

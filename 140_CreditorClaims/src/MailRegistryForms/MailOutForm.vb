@@ -831,11 +831,11 @@ Public Class MailOutForm
 
         Dim mainForm = DirectCast(AMABaseController.[Instance], ManagerProcedureForms.MainController)
         If Not _includeReportOtherDataCurrentState AndAlso cbInReportOtherData.Checked Then
-            mainForm.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.P_HAS_SHOW_OTHER_DATA_IN_MANAGER_REPORT, Nothing)
+            mainForm.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.MailOutOtherDataCheckBox, Nothing)
         End If
 
         If Not String.IsNullOrEmpty(txtMailOutComment.Text) AndAlso txtMailOutComment.Text <> _lastcustomcomment Then
-            mainForm.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.P_CUSTOM_POST_COMMENT_TEXT, Nothing)
+            mainForm.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.MailOutChangeComment, Nothing)
         End If
 
         If cbResponseWaiting.Checked Then

@@ -619,19 +619,19 @@ Namespace MailRegistryForms
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
                                                                                              Interop.Datamart.DMStatisticSections.
-                                                                                                 PremiumOrderedLetter)
+                                                                                                 FormMailRegistrySaveMailTypePremiumOrderLetter)
                     Case MailCategory.SimpleParcel
                         ' [UsageStatisticTracker] Simple parcel created/modified
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
                                                                                              Interop.Datamart.DMStatisticSections.
-                                                                                                 SimpleParcel)
+                                                                                                 FormMailRegistrySaveMailTypeSimpleParcel)
                     Case MailCategory.OrderedParcel
                         ' [UsageStatisticTracker] Ordered parcel created/modified
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
                                                                                              Interop.Datamart.DMStatisticSections.
-                                                                                                 OrderedParcel)
+                                                                                                 FormMailRegistrySaveMailTypeOrderedParcel)
                 End Select
             End If
 

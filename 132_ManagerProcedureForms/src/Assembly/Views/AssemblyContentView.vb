@@ -925,7 +925,7 @@ Namespace Assembly.Views
                                                                                                   StringUtils.ClearSnilsFormat(
                                                                                                       debtorInfo.SNILS),
                                                                                                   DMStatisticSections.
-                                                                                                      ElektronnyeKomitetyKreditorov)
+                                                                                                      CreateDatamartCommitteeAssembly)
 
                     Return resJson
                 End If
@@ -1176,7 +1176,7 @@ Namespace Assembly.Views
                 ' or missing path throws here, after the files are already saved.
                 Process.Start(modelForGenerateInDatamart.путьДоФХ)
             End If
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.UvedomleniyaOSobranii, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GenerateCreditorMeetingsNotificationInPDF, Nothing)
         End Sub
 
         ''' <summary>
@@ -1189,7 +1189,7 @@ Namespace Assembly.Views
             _log.WarnFormat("AssemblyContentView - начали  IExternalMeetingNotification.GenerateReportForIndividualDocuments")
             AssemblyController.SaveNotificationLetters(debtor, model, modelForGenerateInDatamart,
                                                        listMeetingParticipant)
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.UvedomleniyaOSobranii, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GenerateCreditorMeetingsNotificationInPDF, Nothing)
         End Sub
 
         Private Sub SaveNotificationAsPDF_RunWorkerCompleted(sender As Object,

@@ -11,7 +11,7 @@ Public Class PanelNavigateMini
     End Sub
 
     Public Sub SetSections(sections() As AMASection)
-        State = New PanelNavigateWPFState(SectionNameHelper.A(Nothing))
+        State = New PanelNavigateWPFState(SectionCatalog.GetSections(Nothing))
         Me.DataContext = State
     End Sub
 
@@ -20,7 +20,7 @@ Public Class PanelNavigateMini
     ''' current values.
     ''' </summary>
     Public Sub RefreshView(Data As Guid)
-        State = New PanelNavigateWPFState(SectionNameHelper.A(Data))
+        State = New PanelNavigateWPFState(SectionCatalog.GetSections(Data))
         Me.DataContext = State
         State.Refresh()
     End Sub

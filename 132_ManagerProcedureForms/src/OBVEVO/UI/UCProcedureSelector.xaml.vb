@@ -214,7 +214,7 @@ Partial Public Class UCProcedureSelector
                     Case "PrepareFedresursMessage"
                         Dim ctr As MainController = CType(AMABaseController.Instance, MainController)
                         ctr.PrepareFedresursMessage("Завершение регистрации процедуры", Guid.Empty, Nothing, Nothing)
-                        ctr.DoSendStatisticToDatamart(DMStatisticSections.GeneratingMessagesToFEDRESURSFromProcedureCreate, Nothing)
+                        ctr.DoSendStatisticToDatamart(DMStatisticSections.RegisterProcedureElrolorMessageFromRegisterProcedure, Nothing)
                 End Select
 
             End If
@@ -272,7 +272,7 @@ Partial Public Class UCProcedureSelector
         Dim appBase As MainController = CType(AMABaseController.Instance, MainController)
         ReportBO.PrintManagerProcedureList(appBase.AMAState.MainForm.ProceduresList)
         GoogleAnalytics.Instance.SendAction("Процедура", "Печать списка процедур", "Таблица Excel")
-        appBase.DoSendStatisticToDatamart(DMStatisticSections.BuyingLimitedPhoneNumber, Nothing)
+        appBase.DoSendStatisticToDatamart(DMStatisticSections.UCProcedureSelectorPrintProcedures, Nothing)
     End Sub
 
     Private Sub PrintDebtor_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
@@ -514,7 +514,7 @@ Partial Public Class UCProcedureSelector
     Private Sub btnOpenMonitoringProcedures_Click(sender As Object, e As RoutedEventArgs)
         Dim appBase As MainController = TryCast(AMABaseController.Instance, MainController)
         If appBase IsNot Nothing Then
-            appBase.DoSendStatisticToDatamart(DMStatisticSections.Мониторинг_процедур, Nothing)
+            appBase.DoSendStatisticToDatamart(DMStatisticSections.OpenMonitoringProcedures, Nothing)
         End If
 
         ' Tabs appear in the order added: procedure list, EFRSB, Kommersant, then optional

@@ -96,7 +96,7 @@ Partial Public Class UCTopProcedureItem
                     Case "PrepareFedresursMessage"
                         Dim ci = DirectCast(AMABaseController.Instance, MainController)
                         ci.PrepareFedresursMessage("Завершение регистрации процедуры", Nothing, Nothing, Nothing)
-                        ci.DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.dmssFedresursMassageFormed, Nothing)
+                        ci.DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.RegisterProcedureElrolorMessageFromRegisterProcedure, Nothing)
                 End Select
             End If
         Else

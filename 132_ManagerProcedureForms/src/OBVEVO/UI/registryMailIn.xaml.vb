@@ -115,16 +115,16 @@ Public Class registryMailIn
                     Select Case currentItem.Command
                         Case REGISTRY_MAIL
                             RegisterInfoController.OpenForm(New MailInBridge(), contactId, ControllerState.MainForm)
-                            controller.DoSendStatisticToDatamart(DMStatisticSections.RegistryMailIn, Nothing)
+                            controller.DoSendStatisticToDatamart(DMStatisticSections.OpenFormRegisterMail, Nothing)
                         Case REGISTRY_KOMMERSANT
                             ' With g_IsProPlus the person id is empty. Otherwise it is the current
                             ' manager id.
                             Dim personId As Guid = If(g_IsProPlus, Guid.Empty, WorkspaceState.CurrentManagerId)
                             RegisterKommersantController.OpenForm(contactId, personId, ControllerState.MainForm)
-                            controller.DoSendStatisticToDatamart(DMStatisticSections.RegistryKommersantIn, Nothing)
+                            controller.DoSendStatisticToDatamart(DMStatisticSections.OpenFormRegisterKommersant, Nothing)
                         ' All four outcome commands share one statistics section.
                         Case "RegistryAccountTransactionOutcome", "RegistryAccountTransactionPostOutcome", "RegistryAccountTransactionEfrsbOutcome", "RegistryAccountTransactionKommersantOutcome"
-                            controller.DoSendStatisticToDatamart(DMStatisticSections.RegistryAccountTransactionOutcome, Nothing)
+                            controller.DoSendStatisticToDatamart(DMStatisticSections.RegisterOutcomeFromMainToolbar, Nothing)
                     End Select
 
 

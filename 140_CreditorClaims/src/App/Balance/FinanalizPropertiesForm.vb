@@ -68,7 +68,7 @@ Public Class FinanalizPropertiesForm
         ' Every change in the results control is stored and sent at once. This does not depend on
         ' whether the dialog is closed with OK or Cancel.
         GARTARO.Data.CS.FA.BO.Storage.StoreForManProcId(DB.g_Connection, _manProcId, report)
-        Global.Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, Global.Interop.Datamart.DMStatisticSections.FA, Nothing)
+        Global.Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, Global.Interop.Datamart.DMStatisticSections.FormResultsOfFASave, Nothing)
     End Sub
 
     Private ReadOnly Property IsNew As Boolean

@@ -980,7 +980,7 @@ Namespace App.Hashing
                     _log.DebugFormat("......ЭлектроКК - идентификатор собрания: {0}", res)
                     _log.DebugFormat("...ЭлектроКК - Назначили заседание комитета кредиторов")
 
-                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(shortDebtorInfo.INN, shortDebtorInfo.OGRN, StringUtils.ClearSnilsFormat(shortDebtorInfo.SNILS), DMStatisticSections.DMSS_Meeting_of_creditors_Electronic_Creation)
+                    CType(AMABaseController.Instance, MainController).SendDatamartStatistic(shortDebtorInfo.INN, shortDebtorInfo.OGRN, StringUtils.ClearSnilsFormat(shortDebtorInfo.SNILS), DMStatisticSections.CreateDatamartCommitteeAssembly)
 
                     Return res
                 Else
@@ -1235,13 +1235,13 @@ Namespace App.Hashing
                 ' Opens путьДоФХ, which is not necessarily reportFolder.
                 Process.Start(_pdfModel.путьДоФХ)
             End If
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DMSS_Meeting_of_creditors_Notification_PDF, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GenerateCreditorMeetingsNotificationInPDF, Nothing)
         End Sub
 
         Public Sub GenerateReportForIndividualDocuments(reportFolder As String, reportName As String, reportFormat As String) Implements IExternalMeetingNotification.GenerateReportForIndividualDocuments
             Log.WarnFormat("AssemblyContentView - начали  IExternalMeetingNotification.GenerateReportForIndividualDocuments")
             AssemblyController.ExportNotificationLetters(reportFolder, reportName, _pdfModel, _participants)
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DMSS_Meeting_of_creditors_Notification_PDF, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GenerateCreditorMeetingsNotificationInPDF, Nothing)
         End Sub
 #End Region
 

@@ -989,7 +989,7 @@ Public Class RequestBankForm
     Public Sub OnAddManagerSign() Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Procedures.IExternalPacketRequestBank.OnAddManagerSign
         Dim controller As ManagerProcedureForms.MainController = CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController)
         With controller
-            .DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.Adding_signature, Nothing)
+            .DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.PacketRequestBanksAddManagerSign, Nothing)
         End With
     End Sub
 

@@ -429,7 +429,7 @@ Public Class MailOutController2
         End Try
         GenerateInventoryReport(AMAState)
         ' The statistic is sent only after the inventory has been generated.
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DM_STAT_REPORT_FORM_107_PRINT, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.PrintInventoryAttachmentsDocument, Nothing)
     End Sub
 
     Protected Overrides Sub DoAddComment()
@@ -987,7 +987,7 @@ Public Class MailOutController2
             Return
         End If
 
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DM_STAT_MAILOUT_EXPORT_EXCEL, Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ExportMailOutBySelectedProceduresOrManager, Nothing)
         Dim mailExcel = New MailExcelTable(WorkspaceState.CurrentManagerId, exportForm.exportExcelModel)
 
         Dim excelController = New ExportExcelController(AMAState.MainForm, mailExcel)

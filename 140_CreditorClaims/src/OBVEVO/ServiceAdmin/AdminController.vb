@@ -717,7 +717,7 @@ Namespace OBVEVO.ServiceAdmin
                 Dim mc As New MaintenanceController(bridge, lastMngr)
 
                 ' The usage statistic is sent only when maintenance actually starts.
-                Global.Interop.Datamart.DMStatisticSender.Instance.SendStatistic("", "", "", Global.Interop.Datamart.DMStatisticSections.MaintanceAdmin)
+                Global.Interop.Datamart.DMStatisticSender.Instance.SendStatistic("", "", "", Global.Interop.Datamart.DMStatisticSections.MaintenanceStart)
 
                 mc.StartMaintenance(ms)
             End If

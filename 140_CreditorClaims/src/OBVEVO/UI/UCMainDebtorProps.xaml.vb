@@ -18,7 +18,7 @@ Partial Public Class UCMainDebtorProps
     Private Sub BtnDebtorProps_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         ' Sent before the dialog opens, so every click is counted, even a cancelled one.
         CType(UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart( _
-            Global.Interop.Datamart.DMStatisticSections.DMSS_DebtorProps, Nothing)
+            Global.Interop.Datamart.DMStatisticSections.MainToolbarDebtorProps, Nothing)
 
         Dim eDebtorProps As New DebtorForm(AMAState.ManProcId)
         eDebtorProps.ShowDialog()

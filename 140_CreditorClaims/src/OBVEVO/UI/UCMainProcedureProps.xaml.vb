@@ -18,7 +18,7 @@ Partial Public Class UCMainProcedureProps
         ' With no procedure selected, the button does nothing, and no statistics are sent.
         If eManProcId <> Guid.Empty Then
             CType(UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart( _
-                Global.Interop.Datamart.DMStatisticSections.DMSS_CusotdyInfo, Nothing)
+                Global.Interop.Datamart.DMStatisticSections.MainToolbarManagerProcedureProps, Nothing)
             Dim eCustody As New ManagerProcedureForm(eManProcId, Nothing)
             eCustody.ShowDialog(AMAState.MainForm)
             RefreshControls(eCustody)
