@@ -117,9 +117,9 @@ Public Class EfrsbMessagePoster
     Public Sub DoSendStatisticToDatamart(ByVal reditorClaim As Integer) Implements IEfrsbPostMessage.DoSendStatisticToDatamart
         ' Only these three sections are forwarded to the controller. Any other value is ignored.
         Select Case reditorClaim
-            Case Interop.Datamart.DMStatisticSections.CreditorClaim,
-                    Interop.Datamart.DMStatisticSections.CreditorClaimEnterprise,
-                    Interop.Datamart.DMStatisticSections.ClaimRegisterFLF
+            Case Interop.Datamart.DMStatisticSections.FormDataAboutMessageEfrsbSave,
+                    Interop.Datamart.DMStatisticSections.FindInfoByMessageNumber,
+                    Interop.Datamart.DMStatisticSections.ProcedureFinishEFRSB
 
                 GetController.DoSendStatisticToDatamart(CType(reditorClaim, Interop.Datamart.DMStatisticSections), Nothing)
 

@@ -154,7 +154,7 @@ Namespace BackgroundTasks
                     Dim bigWordDocument As String
                     bigWordDocument = ComBO.MoreWordInSingle(
                         GeneratorUtil.GenerateTmpFileName(GenerationBO.GetDocumentName(documentRow.name, (String.Empty)),
-                                                          True, GeneratorUtil.FileExtension.docx),
+                                                          True, GeneratorUtil.FileExtension.DOC),
                         New ArrayList(generateFileNames))
                     ' The list is replaced by a single-item list, so the copy and open loops below
                     ' handle just the merged file.

@@ -10,6 +10,7 @@ Imports log4net
 Imports Newtonsoft.Json
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Common.CS.UI.Dialogs
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
@@ -327,7 +328,7 @@ Namespace BackgroundTasks
                         Dim currentProcedureDebtorName = $"Пакет_запросов_в_банк_для_{PathHelper2.ReplaceInvalidChars(debtorName, "_"c)}"
                         Dim procedureID = CurrentState.ManProcId
                         LogsController.AddInfoToLogAboutGenerationDocument(procedureID, currentId, currentProcedureDebtorName, Path.GetDirectoryName(pathList.FirstOrDefault()), Guid.Empty,
-                                                                           ActionType.Create, SectionType.Document, "Document")
+                                                                           ActionType.CreateRecord, SectionType.Documents, "Document")
                     Catch ex As Exception
                         pr = False
                         Alert.ErrorMessage(Me, ex)
@@ -528,9 +529,9 @@ Namespace BackgroundTasks
 
                         SpouseFIOField =
                             IIf(OBVEVO.Common.Settings.Instance.EnvelopeFrom = OBVEVO.Common.Settings.EnvelopeFromEnum.
-                                             AddMorpher_short_debtor_name OrElse
+                                             ManagerDeptor2 OrElse
                                          OBVEVO.Common.Settings.Instance.EnvelopeFrom = OBVEVO.Common.Settings.EnvelopeFromEnum.
-                                             AddMorpher_short_debtor_name_new, CurrentState.DebtorShortName, CurrentState.DebtorName).
+                                             ManagerDeptor2Short, CurrentState.DebtorShortName, CurrentState.DebtorName).
                                 ToString()
 
                         Dim deptor = DeptorBO.GetById(Me.debtorId).Deptor(0)

@@ -437,9 +437,9 @@ Public Class MailOutController
                     Case FormCustomDialog.CustomDialogResults.Cancel
                         Exit Sub
                     Case FormCustomDialog.CustomDialogResults.Yes
-                        commentStatus = MailOutCommentStatus.ReplaceComment
+                        commentStatus = MailOutCommentStatus.Rewrite
                     Case FormCustomDialog.CustomDialogResults.No
-                        commentStatus = MailOutCommentStatus.CreateComment
+                        commentStatus = MailOutCommentStatus.Append
                 End Select
             End If
 
@@ -450,9 +450,9 @@ Public Class MailOutController
 
                     If (hasRussianPostComment) Then
                         If (Not String.IsNullOrWhiteSpace(row.russian_post_comment)) Then
-                            If (commentStatus = MailOutCommentStatus.ReplaceComment) Then
+                            If (commentStatus = MailOutCommentStatus.Rewrite) Then
                                 UpdateMailOutCommentFromRussianPost(row.mail_id, currentComment)
-                            ElseIf (commentStatus = MailOutCommentStatus.CreateComment) Then
+                            ElseIf (commentStatus = MailOutCommentStatus.Append) Then
                                 Dim addedComment = row.russian_post_comment & vbCrLf & currentComment
                                 UpdateMailOutCommentFromRussianPost(row.mail_id, addedComment)
                             End If

@@ -4,6 +4,7 @@ Imports log4net
 Imports OBVEVO
 Imports OBVEVO.Analytics.API
 Imports OBVEVO.Common
+Imports Common = OBVEVO.Common
 Imports OBVEVO.UIBase
 
 Namespace ManagerProcedureForms

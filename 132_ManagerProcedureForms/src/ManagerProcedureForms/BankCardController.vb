@@ -6,7 +6,7 @@ Imports GARTARO.Domain
 Imports GARTARO.Debtor.Seed.Interfaces
 Imports GARTARO.UserPermission
 Imports OBVEVO.Common
-Imports Common = OBVEVO.Common.Common
+Imports Common = OBVEVO.Common
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Domain

@@ -6,7 +6,7 @@ Imports GARTARO.Data.CS
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Common
-Imports Common = OBVEVO.Common.Common
+Imports Common = OBVEVO.Common
 Imports OBVEVO.Data.CreditorRegistryDS
 Imports OBVEVO.UIBase
 Imports OBVEVO.Domain

@@ -1,5 +1,6 @@
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Domain
 Imports OBVEVO.Domain.Declension
 

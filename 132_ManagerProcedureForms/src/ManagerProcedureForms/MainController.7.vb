@@ -11,7 +11,7 @@ Imports Interop.Instruction
 Imports log4net
 Imports OBVEVO.Analytics
 Imports OBVEVO.Common
-Imports Common = OBVEVO.Common.Common
+Imports Common = OBVEVO.Common
 Imports OBVEVO.Common.CS.Sys
 Imports OBVEVO.Data
 Imports OBVEVO.Data.DBCommon
@@ -62,7 +62,7 @@ Partial Public Class MainController
             End If
         End If
 
-        Me.DoSendStatisticToDatamart(DMStatisticSections.sEFRSBCommonMessage, Nothing)
+        Me.DoSendStatisticToDatamart(DMStatisticSections.EfrsbSendNotImplementedMessage, Nothing)
         ' When decisionType is Nothing, an empty string is passed as the decision id.
         OBVEVO.Interop.Elrolor.DoElrolorUnimplementedMessage(AMAState.MainForm, AMAState.ManProcId, Global.Interop.Elrolor.Controller.ControllerEFRSB.GetMessageTypeFromForm(messageType.db_value), If(decisionType Is Nothing, String.Empty, decisionType.id))
     End Sub
@@ -158,11 +158,11 @@ Partial Public Class MainController
         Dim sendToImportFromExcel = New ImportAccountTransactions(AMAState.MainForm)
         ' The "started" statistic is sent before the dialog opens, even if the user cancels. The
         ' second statistic is sent only after a non-cancelled import.
-        DoSendStatisticToDatamart(DMStatisticSections.sAdd1CTransactionsFromExcel, Nothing)
+        DoSendStatisticToDatamart(DMStatisticSections.ImportAccountTransactions, Nothing)
         If sendToImportFromExcel.Import(AMAState.ManProcId) = DialogResult.Cancel Then
             Return
         End If
-        DoSendStatisticToDatamart(DMStatisticSections.sStartImportTransactionsFromExcel, Nothing)
+        DoSendStatisticToDatamart(DMStatisticSections.ImportIncomesOutcomesFromExcel, Nothing)
         DoCommand("Refresh")
     End Sub
 
@@ -559,7 +559,7 @@ Partial Public Class MainController
             Alert.Info(AMAState.MainForm, "Данный функционал не доступен для редакции ЛАЙТ")
             Exit Sub
         Else
-            DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.sTaskManagerMassPay)
+            DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.MassiveRepaymentLivingWages)
 
             Dim bridge As New LivingWageRepaymentBridge
             Dim addingCreditorsLoop = New FormMassiveRepayments(bridge, Nothing)

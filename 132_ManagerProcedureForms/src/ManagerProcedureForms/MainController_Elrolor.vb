@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports OBVEVO.Data
 Imports OBVEVO.UIBase
 Imports OBVEVO.Common
-Imports Common = OBVEVO.Common.Common
+Imports Common = OBVEVO.Common
 Imports GARTARO.UserPermission
 Imports OBVEVO.Interop
 Imports Interop.Datamart
@@ -68,7 +68,7 @@ Partial Public Class MainController
         CreditorMeeting.ElrolorMeetingMessages.AssemblyMessage2(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
 
         ' Recorded unconditionally once the message routine returns.
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
     End Sub
 
     ''' <summary>
@@ -136,7 +136,7 @@ Partial Public Class MainController
             OBVEVO.Interop.Elrolor.PostFedresursMessage(Me.AMAState.ManProcId, form.MessageData.Message.EditedText, owner)
 
             ' Statistics are recorded only after a confirmed dialog.
-            Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+            Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
             ' A non-empty repeatCode reopens the whole flow after each confirmed send, with
             ' default settings and owner. It ends when the user closes the form without
@@ -179,7 +179,7 @@ Partial Public Class MainController
         ' Posting and statistics run on every path past the permission check.
         OBVEVO.Interop.Elrolor.PostElrolorMessage2(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -273,7 +273,7 @@ Partial Public Class MainController
 
         ' Statistics are recorded only on this path.
         CreditorMeeting.ElrolorMeetingMessages.AssemlbyResultMessage2(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
    
@@ -305,7 +305,7 @@ Partial Public Class MainController
         End If
         ' Unlike SendCreditorMeetingResult, this runs on every path past the permission check,
         ' including missing data and a blocking status.
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -331,7 +331,7 @@ Partial Public Class MainController
         Dim meetingAdapter = New CreditorMeeting.AssemblyAdapter(documentDS)
         CreditorMeeting.ElrolorMeetingMessages.CommAssemblyMessage(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
     End Sub
 
     ''' <summary>
@@ -355,7 +355,7 @@ Partial Public Class MainController
         Dim meetingAdapter = New CreditorMeeting.AssemblyAdapter(documentDS)
         CreditorMeeting.ElrolorMeetingMessages.WorkerAssemblyMessage(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -385,7 +385,7 @@ Partial Public Class MainController
         Else
             Alert.Info(Me.AMAState.MainForm, "В систему не внесены данные о текущем собрании работников")
         End If
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -411,7 +411,7 @@ Partial Public Class MainController
         Dim meetingAdapter = New CreditorMeeting.AssemblyAdapter(documentDS)
         CreditorMeeting.ElrolorMeetingMessages.BuilderAssemblyMessage(meetingAdapter, CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm, Nothing)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -441,7 +441,7 @@ Partial Public Class MainController
         Else
             Alert.Info(Me.AMAState.MainForm, "В систему не внесены данные о текущем собрании участников строительства")
         End If
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -461,7 +461,7 @@ Partial Public Class MainController
 
         OBVEVO.Interop.Elrolor.ElrolorProcedureExtensionMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -474,7 +474,7 @@ Partial Public Class MainController
 
         OBVEVO.Interop.Elrolor.ElrolorStatementAUMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -487,7 +487,7 @@ Partial Public Class MainController
 
         OBVEVO.Interop.Elrolor.ElrolorAppraiserReportMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -500,7 +500,7 @@ Partial Public Class MainController
 
         OBVEVO.Interop.Elrolor.ElrolorDeliberateBankruptcyMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -513,7 +513,7 @@ Partial Public Class MainController
 
         OBVEVO.Interop.Elrolor.ElrolorFailureToApplyRulesOnExemptionMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 
@@ -526,7 +526,7 @@ Partial Public Class MainController
 
         OBVEVO.Interop.Elrolor.ElrolorDeclarationPersonSusidiaryMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
     Public Sub SendCreditorChoiceRightChange()
@@ -538,7 +538,7 @@ Partial Public Class MainController
 
         OBVEVO.Interop.Elrolor.ElrolorChangeCreditorChoiceRightSubsidiaryMessage(CreditorClaims.WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, Me.AMAState.DebtorID, Me.AMAState.MainForm)
 
-        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FedresursMessage, Nothing)
+        Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
 
     End Sub
 

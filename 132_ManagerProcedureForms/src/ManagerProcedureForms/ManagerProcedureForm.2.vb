@@ -17,7 +17,7 @@ Partial Public Class ManagerProcedureForm
 #End Region
 
 #Region "Private Fields"
-    Private CurrentAction As ProcedureNotice = ProcedureNotice.None
+    Friend CurrentAction As ProcedureNotice = ProcedureNotice.None
     Private _copyPhotos As Boolean = True
     Private _managerId As Guid = Guid.Empty
     Private _procedureTypeId As Guid = Guid.Empty

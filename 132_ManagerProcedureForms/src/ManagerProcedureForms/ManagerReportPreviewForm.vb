@@ -31,6 +31,7 @@ Imports Newtonsoft.Json
 Imports OBVEVO.Analytics
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Common.CS.Providers
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO

@@ -10,6 +10,7 @@ Imports OBVEVO.WebForms.Interfaces
 Imports OBVEVO.WebForms.Helpers
 Imports OBVEVO.Reports.CS.ReportLib
 Imports GARTARO.Data.CS
+Imports Common = OBVEVO.Common
 Imports GARTARO.Data.CS.CustomMessageBox.Forms
 Imports GARTARO.Data.CS.CustomMessageBox.Controller
 Imports Interop.Instruction

@@ -4,6 +4,7 @@ Imports OBVEVO.Analytics
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Data
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 
 Namespace ManagerProcedureForms
     Partial Public Class NewsForm

@@ -20,6 +20,7 @@ Imports OBVEVO.Analytics
 Imports OBVEVO.Analytics.API
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Common.CS.UI.Dialogs
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO

@@ -7,7 +7,7 @@ Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Data.BO.Mail
 Imports OBVEVO.Common
-Imports Common = OBVEVO.Common.Common
+Imports Common = OBVEVO.Common
 Imports OBVEVO.UIBase
 Imports GARTARO.UserPermission
 Imports GARTARO.Common.CS

@@ -1,5 +1,5 @@
 Imports OBVEVO.Common
-Imports Common = OBVEVO.Common.Common
+Imports Common = OBVEVO.Common
 Imports OBVEVO.UIBase
 Imports OBVEVO.Data
 Imports AMA.BankruptcyEstate

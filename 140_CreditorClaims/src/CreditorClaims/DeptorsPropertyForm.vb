@@ -3,6 +3,7 @@ Imports OBVEVO.Data.BO
 Imports OBVEVO.Data.DBCommon
 Imports OBVEVO.Common.Util
 Imports OBVEVO.Common
+Imports Common = OBVEVO.Common
 Imports OBVEVO.Common.Validation
 Imports OBVEVO.UIBase
 Imports OBVEVO.Analytics

@@ -12,6 +12,7 @@ Imports OBVEVO.Analytics
 Imports OBVEVO.Analytics.API
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Domain.Address

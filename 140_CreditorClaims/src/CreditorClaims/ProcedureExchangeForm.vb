@@ -3,6 +3,7 @@ Imports System.Runtime.InteropServices
 Imports System.Web.Script.Serialization
 Imports OBVEVO
 Imports OBVEVO.Common
+Imports Common = OBVEVO.Common
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports GARTARO.Domain

@@ -3,6 +3,7 @@ Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Reports.BO
 Imports OBVEVO.Common
+Imports Common = OBVEVO.Common
 Imports OBVEVO.Reports
 Imports OBVEVO.Common.Util
 Imports OBVEVO.Common.Validation

@@ -11,6 +11,7 @@ Imports ManagerProcedureForms
 Imports Newtonsoft.Json
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Domain
@@ -110,11 +111,11 @@ Namespace Assembly.Views
                         index = PathHelper.AssemblyIndex
                         ' IIf returns Object, hence the CType. Both branches are enum constants,
                         ' so evaluating both has no side effect.
-                        AssemblyController.AssemblyType = CType(IIf(AMAState.IsBuilderDeptor, AssemblyType.BuildersCreditors, AssemblyType.Creditors), AssemblyType)
+                        AssemblyController.AssemblyType = CType(IIf(AMAState.IsBuilderDeptor, AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType)
 
                     Case "AssemblyCommitteeCreditorSection"
                         index = PathHelper.CommAssemblyIndex
-                        AssemblyController.AssemblyType = AssemblyType.CreditorsCommittee
+                        AssemblyController.AssemblyType = AssemblyType.Committee
 
                     Case "AssemblyWorkerSection"
                         index = PathHelper.AssmblyWorkerIndex
@@ -122,7 +123,7 @@ Namespace Assembly.Views
 
                     Case "AssemblyDevelopers"
                         index = PathHelper.AssemblyDevelopersIndex
-                        AssemblyController.AssemblyType = AssemblyType.Developers
+                        AssemblyController.AssemblyType = AssemblyType.Builders
                 End Select
 
                 ' AssemblyType is set before navigating, so the controller already has the right
@@ -404,7 +405,7 @@ Namespace Assembly.Views
             modelForGenerateInDatamart.сохранитьКакАрхив = pdftimaster.сохранитьКакАрхив
             modelForGenerateInDatamart.сертификат = pdftimaster.сертификат
 
-            listMeetingParticipant = AssemblyController.BuildParticipantList(json)
+            listMeetingParticipant = AssemblyController.BuildMeetingParticipants(json)
             ' The Boolean named jsonManagerProcedureList sets both the batch flag at 365 and
             ' isFromIndividual. The two settings cannot differ for one run.
             isFromIndividual = jsonManagerProcedureList
@@ -503,7 +504,7 @@ Namespace Assembly.Views
         End Function
 
         Function GetLinkEfrsbMessageResultText() As String Implements IExternalElrolorSub.GetLinkEfrsbMessageResultText
-            Return AssemblyController.GetDataLinkText()
+            Return AssemblyController.GetEfrsbLinkText()
         End Function
 
         ''' <summary>
@@ -535,7 +536,7 @@ Namespace Assembly.Views
 
         Sub OpenRequestContractKommersant() Implements IExternalElrolorSub.OpenRequestContractKommersant
             _log.Warn("AssemblyContentView - начали IAssembly.OpenRequestContractKommersant")
-            AssemblyController.AttachNotificationDocument()
+            AssemblyController.OpenEfrsbDocument()
         End Sub
 
         'Добавление представителя
@@ -1133,7 +1134,7 @@ Namespace Assembly.Views
             _log.WarnFormat("AssemblyContentView - начали  IExternalMeetingNotification.GetContentData")
             ' Every input comes from fields set by SaveNotificationAsPDF. If the page calls this
             ' before that method has run, it gets an empty participant list and False flags.
-            Dim applicationFromDatamart As String = AssemblyController.A(listMeetingParticipant,
+            Dim applicationFromDatamart As String = AssemblyController.GetContentData(listMeetingParticipant,
                                                                          isFromIndividual, addQuestionManagerSign,
                                                                          modelForGenerateInDatamart.
                                                                              добавитьВДелопроизводство)
@@ -1167,7 +1168,7 @@ Namespace Assembly.Views
             ' One PDF per participant in the stored list. With an empty list nothing is saved, but
             ' the folder may still be opened and the statistic is still sent.
             For Each participant In listMeetingParticipant
-                AssemblyController.SaveNotificationAsPdf(debtor, jsonManagerProcedureList, modelForGenerateInDatamart,
+                AssemblyController.SaveNotificationFile(debtor, jsonManagerProcedureList, modelForGenerateInDatamart,
                                                          participant, Nothing, True)
             Next
             Progress.CloseP()
@@ -1187,7 +1188,7 @@ Namespace Assembly.Views
                                                         jsonManagerProcedureList As String) _
             Implements IExternalMeetingNotification.GenerateReportForIndividualDocuments
             _log.WarnFormat("AssemblyContentView - начали  IExternalMeetingNotification.GenerateReportForIndividualDocuments")
-            AssemblyController.SaveNotificationLetters(debtor, model, modelForGenerateInDatamart,
+            AssemblyController.ExportNotificationLetters(debtor, model, modelForGenerateInDatamart,
                                                        listMeetingParticipant)
             DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GenerateCreditorMeetingsNotificationInPDF, Nothing)
         End Sub

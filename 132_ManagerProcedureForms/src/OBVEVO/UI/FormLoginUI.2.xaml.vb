@@ -27,7 +27,7 @@ Namespace OBVEVO.UI
         logins = (From u In UserBO.GetEnterpriseUsers().User Select u.login).ToList()
       Else
         Dim proUsers = UserBO.GetProUsers()
-        For Each user As GARTARO.Data.UserDS.UserRow In proUsers.User
+        For Each user As OBVEVO.Data.UserDS.UserRow In proUsers.User
           Dim manager = ManagerBO.GetById(user.manager_id)
           If manager.Manager.Count > 0 Then
             If ManagerProcedureForms.LicenseManager2.ManagerExists(manager.Manager(0).lastname, manager.Manager(0).middlename, manager.Manager(0).firstname) = True Then

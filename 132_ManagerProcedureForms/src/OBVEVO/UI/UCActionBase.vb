@@ -68,7 +68,7 @@ Public Class UIActionBase
     ''' </summary>
     ReadOnly Property ChooseCommand() As ICommand
         Get
-            Return New BaseCommand.Implement(Of Object)(
+            Return New CreditorClaims.RelayCommand(
                 Sub(item)
                     AMABaseController.Instance.DoCommand(Command)
                 End Sub)

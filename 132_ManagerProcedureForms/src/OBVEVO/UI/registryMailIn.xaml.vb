@@ -40,7 +40,7 @@ Public Class registryMailIn
     End Property
     Private ReadOnly Property CurrentSection() As String
         Get
-            Return Common.ToString(ControllerState.CurrentSection)
+            Return SectionCatalog.GetSectionName(ControllerState.CurrentSection)
         End Get
     End Property
 

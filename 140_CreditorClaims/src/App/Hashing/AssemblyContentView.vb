@@ -12,6 +12,7 @@ Imports Interop.Instruction
 Imports Newtonsoft.Json
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Domain.CreditorMeetings

@@ -492,9 +492,9 @@ Public Class MailOutController2
                 Case FormCustomDialog.CustomDialogResults.Cancel
                     Exit Sub
                 Case FormCustomDialog.CustomDialogResults.Yes
-                    ResultToQuestionIsExistindCommentAboutMailOut = MailOutCommentStatus.Replace
+                    ResultToQuestionIsExistindCommentAboutMailOut = MailOutCommentStatus.Rewrite
                 Case FormCustomDialog.CustomDialogResults.No
-                    ResultToQuestionIsExistindCommentAboutMailOut = MailOutCommentStatus.AddToEnd
+                    ResultToQuestionIsExistindCommentAboutMailOut = MailOutCommentStatus.Append
             End Select
         End If
 
@@ -507,11 +507,11 @@ Public Class MailOutController2
                 If isRouteCommentExists Then
                     If Not String.IsNullOrWhiteSpace(row.russian_post_comment) Then
                         Select Case ResultToQuestionIsExistindCommentAboutMailOut
-                            Case MailOutCommentStatus.Replace
+                            Case MailOutCommentStatus.Rewrite
                                 ' Each row is saved separately. A failure on one row is logged and
                                 ' the loop continues with the rest.
                                 ReplaceCommentInMailOut(row.mail_id, newComment)
-                            Case MailOutCommentStatus.AddToEnd
+                            Case MailOutCommentStatus.Append
                                 ' Appending puts the new text on its own line after the old one.
                                 Dim result As String = $"{row.russian_post_comment}{vbCrLf}{newComment}"
                                 ReplaceCommentInMailOut(row.mail_id, result)

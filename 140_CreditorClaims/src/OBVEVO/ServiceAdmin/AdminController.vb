@@ -1,6 +1,7 @@
 Imports System.Text
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Data
 Imports GARTARO.Data.CS.Maintenance
 Imports GARTARO.Data.CS.Maintenance.BO
