@@ -72,7 +72,7 @@ Public Class DepositInfoService
          If frmDeposit.ShowDialog(owner) = DialogResult.OK Then
             result = frmDeposit._infoAboutDeposit
 
-            OBVEVO.Data.BO.ManagerProcedureBO.UpdateInfoAboutDeposit(manProcId, result, Nothing)
+            OBVEVO.Data.BO.ManagerProcedureBO.UpdateInfoAboutDeposit(manProcId, Newtonsoft.Json.JsonConvert.SerializeObject(result), Nothing)
 
             storeInActionDoc = frmDeposit._docRequested
          End If

@@ -261,7 +261,7 @@ Namespace BackgroundTasks
 
         Public Sub AddToMailOut(ByVal mailDataJSON As String) Implements IExternalPacketRequestBank.AddToMailOut
             Dim models = JsonConvert.DeserializeObject(Of RecipientsModel())(mailDataJSON)
-            recipientMailOutCreator.CreateRecipientMailOuts(models, True, False, String.Empty, PartyKind.Bank, MailOutOption.None, Nothing, Guid.Empty)
+            recipientMailOutCreator.CreateRecipientMailOuts(models, True, False, String.Empty, PartyKind.Bank, Global.App.Tuples.RequestDescriptionBuilder.SpouseRelation.None, Nothing, Guid.Empty)
         End Sub
 
         Public Sub SaveAsDoc(ByVal docNamesJson As String, ByVal bankCardNum As String, ByVal targetFolder As String, ByVal open As Boolean, ByVal isOneDoc As Boolean, ByVal addManagerPass As Boolean) Implements IExternalPacketRequestBank.SaveAsDoc
@@ -579,7 +579,7 @@ Namespace BackgroundTasks
                            Select Case formArgs.FormName
                                Case "OpenFolderDialog"
 
-                                   Dim dlg As FolderBrowserDialogEx = New FolderBrowserDialogEx
+                                   Dim dlg As OBVEVO.Common.CS.UI.Dialogs.FolderBrowserDialogEx = New OBVEVO.Common.CS.UI.Dialogs.FolderBrowserDialogEx
 
                                    dlg.ShowEditbox = True
 
@@ -658,7 +658,7 @@ Namespace BackgroundTasks
             Using bw As New BackgroundWorker
                 bw.WorkerSupportsCancellation = True
                 AddHandler bw.DoWork, AddressOf BwGeneratePDF_DoWork
-                Dim bwInputPrintArgs As New DocumentRequest()
+                Dim bwInputPrintArgs As New CreditorClaims.PacketDocumentRequest()
                 bwInputPrintArgs.DocNames = JsonConvert.DeserializeObject(Of List(Of String))(docNamesJson)
                 bwInputPrintArgs.PathToSave = pathToSave
                 bwInputPrintArgs.OpenAfterSave = openAfterSave
@@ -700,7 +700,7 @@ Namespace BackgroundTasks
         End Sub
 
         Private Sub BwGeneratePDF_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs)
-            Dim bwInputPrintArgs = TryCast(e.Argument, DocumentRequest)
+            Dim bwInputPrintArgs = TryCast(e.Argument, CreditorClaims.PacketDocumentRequest)
             If bwInputPrintArgs IsNot Nothing Then
                 packageGenerator.Generate(bwInputPrintArgs)
             End If
@@ -749,7 +749,7 @@ Namespace BackgroundTasks
 
         Private Function GetProcedureModel() As Object
             Dim currentManagerProcedureId As Guid = Me.managerProcedureId
-            Dim info = ManagerProcedureController.GetManagerProcedureInfo(currentManagerProcedureId)
+            Dim info = OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(currentManagerProcedureId)
             Return info
         End Function
 

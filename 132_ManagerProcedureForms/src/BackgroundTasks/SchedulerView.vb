@@ -109,12 +109,12 @@ Namespace BackgroundTasks
 
         Protected Overrides ReadOnly Property CurrentState() As GridViewState
             Get
-                Return New SchedulerState(Me)
+                Return New Global.App.Tuples.ContentState(Me)
             End Get
         End Property
         Public Overrides ReadOnly Property ContentViewState() As GridViewState
             Get
-                Return CType(State, SchedulerState)
+                Return CType(State, Global.App.Tuples.ContentState)
             End Get
         End Property
 
@@ -589,8 +589,8 @@ Namespace BackgroundTasks
                     Case Else
                         If Not rowAppointment.Ismanproc_idNull AndAlso rowAppointment.manproc_id <> System.Guid.Empty Then
                             Dim logs = New LogsController()
-                            logs.AddLogsToRow(rowAppointment, BuildDeletedMessage(rowAppointment, WorkspaceState.CurrentUser), "Удалена запись", WorkspaceState.CurrentUser, adapter.Appointments(0).manproc_id)
-                            logs.SaveLogsToDB()
+                            logs.AddLogsToRow(rowAppointment, BuildDeletedMessage(rowAppointment, WorkspaceState.CurrentUser), "Удалена запись", WorkspaceState.CurrentUser.Id, adapter.Appointments(0).manproc_id)
+                            logs.SaveLogsToDB(Nothing)
                         End If
                 End Select
 

@@ -30,7 +30,7 @@ Public Class MailOutController
 
         Me.otherMenu = _
                    New ActionToolbar("OtherMenu", "Ещё", String.Empty, _
-                   ActionTypes.Popup, _
+                   ActionTypes.Menu, _
                    {MailActions.ReturnAction, _
                     MailActions.PrintInventoryAction, MailActions.AddCommentAction}) With {.IsVisibleText = True}
 
@@ -38,7 +38,7 @@ Public Class MailOutController
             Dim row As ManagerDS.ManagerRow
             row = ManagerBO.GetById(CreditorClaims.WorkspaceState.CurrentManagerId).Manager(0)
             If (Not row.Isdefault_post_addressNull AndAlso row.default_post_address >= 0) Then
-                DirectCast(CommonActions.PrintEnvelopeAction.SubActions(row.default_post_address), ActionToolbar).FontStyle = Drawing.FontStyle.Bold
+                DirectCast(ActionDefinitions.PrintEnvelopeAction.SubActions(row.default_post_address), ActionToolbar).FontStyle = Drawing.FontStyle.Bold
             End If
         End If
 
@@ -52,7 +52,7 @@ Public Class MailOutController
 
     Public Overrides ReadOnly Property PrintActions() As Action()
         Get
-            Return New Action() {MailActions.ExportExcelAction, CommonActions.PrintAction}
+            Return New Action() {MailActions.ExportExcelAction, ActionDefinitions.PrintAction}
         End Get
     End Property
 
@@ -143,20 +143,20 @@ Public Class MailOutController
     Public Overrides ReadOnly Property ToolbarActions() As Action()
         Get
             If Settings.Instance.EVRONO Then
-                Return New Action() {Me.FirstAction, MailActions.ResponseAction, MailActions.PacketRequestAction, MailActions.ToBankOutAction, MailActions.CopyAction, CommonActions.PrintEnvelopeAction, MailActions.DeleteAction, MailActions.MailRegistryAction, Me.otherMenu}
+                Return New Action() {Me.FirstAction, MailActions.ResponseAction, MailActions.PacketRequestAction, MailActions.ToBankOutAction, MailActions.CopyAction, ActionDefinitions.PrintEnvelopeAction, MailActions.DeleteAction, MailActions.MailRegistryAction, Me.otherMenu}
             End If
 
-            Return New Action() {Me.FirstAction, MailActions.ResponseAction, MailActions.PacketRequestAction, MailActions.CopyAction, CommonActions.PrintEnvelopeAction, MailActions.DeleteAction, MailActions.MailRegistryAction, Me.otherMenu}
+            Return New Action() {Me.FirstAction, MailActions.ResponseAction, MailActions.PacketRequestAction, MailActions.CopyAction, ActionDefinitions.PrintEnvelopeAction, MailActions.DeleteAction, MailActions.MailRegistryAction, Me.otherMenu}
         End Get
     End Property
 
     Public Overrides ReadOnly Property PopupActions() As Action()
         Get
             If Settings.Instance.EVRONO Then
-                Return New Action() {MailActions.ShowPropsAction, MailActions.CopyAction, CommonActions.PrintEnvelopeAction, MailActions.ResponseAction, MailActions.ToBankOutAction, MailActions.DeleteAction, Me.otherMenu}
+                Return New Action() {MailActions.ShowPropsAction, MailActions.CopyAction, ActionDefinitions.PrintEnvelopeAction, MailActions.ResponseAction, MailActions.ToBankOutAction, MailActions.DeleteAction, Me.otherMenu}
             End If
 
-            Return New Action() {MailActions.ShowPropsAction, MailActions.CopyAction, CommonActions.PrintEnvelopeAction, MailActions.ResponseAction, MailActions.DeleteAction, Me.otherMenu}
+            Return New Action() {MailActions.ShowPropsAction, MailActions.CopyAction, ActionDefinitions.PrintEnvelopeAction, MailActions.ResponseAction, MailActions.DeleteAction, Me.otherMenu}
         End Get
     End Property
 
@@ -250,10 +250,10 @@ Public Class MailOutController
             Alert.Warning(AMAState.MainForm, "Выберите исходящее, на которое требуется зарегистрировать ответ")
             Exit Sub
         End If
-        Dim form = New MailOutProps.ResponseMailOutForm(AMAState.ManProcId, Guid.Empty, CreditorClaims.WorkspaceState.CurrentUser.Id, DirectCast(AMAState.CurrentRow, MailOutRow).mail_id, False)
+        Dim form = New MailRegistryForms.MailInPropsForm(AMAState.ManProcId, Guid.Empty, CreditorClaims.WorkspaceState.CurrentUser.Id, DirectCast(AMAState.CurrentRow, MailOutRow).mail_id, False)
         If (form.ShowDialog(AMAState.MainForm) = DialogResult.OK) Then
             DoCommand("Refresh")
-            MailLinksHelper.ShowLinksToOutgoings(AMAState.ManProcId)
+            MailInController.SendDocumentsArchive(AMAState.ManProcId)
         End If
     End Sub
 
@@ -851,7 +851,7 @@ Public Class MailOutController
         End If
         Dim logs As New LogsController
         logs.AddLogsToRow(row, "Удалена запись ", msg, CreditorClaims.WorkspaceState.CurrentUser.Id, AMAState.ManProcId)
-        logs.SaveLogsToDB()
+        logs.SaveLogsToDB(Nothing)
     End Sub
 
     Private Sub DoExportExcel()
@@ -880,7 +880,7 @@ Public Class MailOutController
                 Dim excelTable As New GARTARO.Data.CS.Documents.ExportExcel.MailExcelTable(CreditorClaims.WorkspaceState.CurrentManagerId, form.exportExcelModel)
 
                 Dim exportExcelController As New GARTARO.Data.CS.Documents.ExportExcel.ExportExcelController(AMAState.MainForm, excelTable)
-                Dim progress = New FormProgress("Генерация документа", AddressOf exportExcelController.StartGeneratingProcess)
+                Dim progress = New FormProgress("Генерация документа", exportExcelController)
                 exportExcelController.StartGeneratingProcess()
                 progress.ShowDialog(AMAState.MainForm)
             End If
@@ -903,7 +903,7 @@ Public Class MailOutController
             End Try
         End If
 
-        path = Approvals.MailFolderHelper.GetMailFolderPath(AMAState.ManProcId, DBCommon.MailTypeEnum.MailOut)
+        path = Global.App.Interop.CorrespondenceFolders.GetMailTypeFolder(AMAState.ManProcId, DBCommon.MailTypeEnum.MailOut)
 
         Try
             Call valvinia.[mod].evrono.binded.[Module].ExportPackage(path, False, DB.g_Connection.ConnectionString, Nothing, AMAState.ManProcId)
