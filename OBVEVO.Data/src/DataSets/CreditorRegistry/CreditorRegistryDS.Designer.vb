@@ -258,6 +258,11 @@ Partial Public Class CreditorRegistryDS
         Private columnregistry_id As System.Data.DataColumn
         
         Private column_building_name As System.Data.DataColumn
+        Private column_inn As System.Data.DataColumn
+        Private column_post_index As System.Data.DataColumn
+        Private column_region1 As System.Data.DataColumn
+        Private column_city As System.Data.DataColumn
+        Private column_a_address As System.Data.DataColumn
         
         Private column_is_hist As System.Data.DataColumn
         
@@ -369,6 +374,36 @@ Partial Public Class CreditorRegistryDS
         Public ReadOnly Property _building_nameColumn() As System.Data.DataColumn
             Get
                 Return Me.column_building_name
+            End Get
+        End Property
+        
+        Public ReadOnly Property _innColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_inn
+            End Get
+        End Property
+        
+        Public ReadOnly Property _post_indexColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_post_index
+            End Get
+        End Property
+        
+        Public ReadOnly Property _region1Column() As System.Data.DataColumn
+            Get
+                Return Me.column_region1
+            End Get
+        End Property
+        
+        Public ReadOnly Property _cityColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_city
+            End Get
+        End Property
+        
+        Public ReadOnly Property _a_addressColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_a_address
             End Get
         End Property
         
@@ -646,6 +681,11 @@ Partial Public Class CreditorRegistryDS
         Friend Sub InitVars()
             Me.columnregistry_id = Me.Columns("registry_id")
             Me.column_building_name = Me.Columns("_building_name")
+            Me.column_inn = Me.Columns("_inn")
+            Me.column_post_index = Me.Columns("_post_index")
+            Me.column_region1 = Me.Columns("_region1")
+            Me.column_city = Me.Columns("_city")
+            Me.column_a_address = Me.Columns("_a_address")
             Me.column_is_hist = Me.Columns("_is_hist")
             Me.column_isPercent = Me.Columns("_isPercent")
             Me.column_name = Me.Columns("_name")
@@ -686,6 +726,16 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.columnregistry_id)
             Me.column_building_name = New System.Data.DataColumn("_building_name", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.column_building_name)
+            Me.column_inn = New System.Data.DataColumn("_inn", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_inn)
+            Me.column_post_index = New System.Data.DataColumn("_post_index", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_post_index)
+            Me.column_region1 = New System.Data.DataColumn("_region1", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_region1)
+            Me.column_city = New System.Data.DataColumn("_city", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_city)
+            Me.column_a_address = New System.Data.DataColumn("_a_address", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_a_address)
             Me.column_is_hist = New System.Data.DataColumn("_is_hist", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.column_is_hist)
             Me.column_isPercent = New System.Data.DataColumn("_isPercent", GetType(Boolean), Nothing, System.Data.MappingType.Element)
@@ -832,6 +882,71 @@ Partial Public Class CreditorRegistryDS
             End Get
             Set
                 Me(Me.tableCreditorRegistry._building_nameColumn) = value
+            End Set
+        End Property
+        
+        Public Property _inn() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorRegistry._innColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorRegistry._innColumn) = value
+            End Set
+        End Property
+        
+        Public Property _post_index() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorRegistry._post_indexColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorRegistry._post_indexColumn) = value
+            End Set
+        End Property
+        
+        Public Property _region1() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorRegistry._region1Column),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorRegistry._region1Column) = value
+            End Set
+        End Property
+        
+        Public Property _city() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorRegistry._cityColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorRegistry._cityColumn) = value
+            End Set
+        End Property
+        
+        Public Property _a_address() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorRegistry._a_addressColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorRegistry._a_addressColumn) = value
             End Set
         End Property
         
@@ -1270,6 +1385,46 @@ Partial Public Class CreditorRegistryDS
         
         Public Sub Set_building_nameNull()
             Me(Me.tableCreditorRegistry._building_nameColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Is_innNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorRegistry._innColumn)
+        End Function
+        
+        Public Sub Set_innNull()
+            Me(Me.tableCreditorRegistry._innColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Is_post_indexNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorRegistry._post_indexColumn)
+        End Function
+        
+        Public Sub Set_post_indexNull()
+            Me(Me.tableCreditorRegistry._post_indexColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Is_region1Null() As Boolean
+            Return Me.IsNull(Me.tableCreditorRegistry._region1Column)
+        End Function
+        
+        Public Sub Set_region1Null()
+            Me(Me.tableCreditorRegistry._region1Column) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Is_cityNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorRegistry._cityColumn)
+        End Function
+        
+        Public Sub Set_cityNull()
+            Me(Me.tableCreditorRegistry._cityColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Is_a_addressNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorRegistry._a_addressColumn)
+        End Function
+        
+        Public Sub Set_a_addressNull()
+            Me(Me.tableCreditorRegistry._a_addressColumn) = System.Convert.DBNull
         End Sub
         
         Public Function Is_is_histNull() As Boolean

@@ -12,14 +12,16 @@ Namespace CreditorRegistryDSTableAdapters
     End Module
 
     ''' <summary>
-    ''' Reads the creditors of the registry (CreditorRegistry rows) with the contact's name (_name)
-    ''' and the building's (_building_name), and writes the registry rows.
+    ''' Reads the creditors of the registry (CreditorRegistry rows) with the contact's name (_name),
+    ''' INN and address (_inn, _post_index, _region1, _city, _a_address) and the building's
+    ''' (_building_name), and writes the registry rows.
     ''' </summary>
     Public Class CreditorRegistryTableAdapter
         Inherits TableAdapterBase
 
         Private Shared ReadOnly SelectText As String =
-            "SELECT CR.*, " & ContactName("C") & " AS _name, B.name AS _building_name " &
+            "SELECT CR.*, " & ContactName("C") & " AS _name, B.name AS _building_name, " &
+            "C.inn AS _inn, C.post_index AS _post_index, C.region1 AS _region1, C.city AS _city, C.a_address AS _a_address " &
             "FROM (CreditorRegistry AS CR LEFT JOIN Contact AS C ON C.contact_id = CR.contact_id) " &
             "LEFT JOIN Building AS B ON B.building_id = CR.building_id"
 
