@@ -991,9 +991,9 @@ Public Class PacketRequestBridge
             Dim formDialogResult = formDigitalCertificates.ShowDialog(_owner)
             If formDialogResult = DialogResult.OK Then
                 selectedCertificate = formDigitalCertificates.SelectedCertificate
-                SendStatisticToDatamart(DMStatisticSections.CreateDocSign)
+                SendStatisticToDatamart(DMStatisticSections.UnionPacketRequestZipSignature)
             ElseIf formDialogResult = DialogResult.Ignore Then
-                SendStatisticToDatamart(DMStatisticSections.CreateDocUnsign)
+                SendStatisticToDatamart(DMStatisticSections.UnionPacketRequestZipWithoutSignature)
                 Return DigitalSignatureWithoutSignature
             Else
                 Return Nothing
@@ -1087,7 +1087,7 @@ Public Class PacketRequestBridge
     End Function
     Public Function OpenPacketRequestKindForm(Optional kind As PacketRequestKind = PacketRequestKind.KO) As PacketRequestKind Implements IPacketRequestBridge.OpenPacketRequestKindForm
 
-        SendStatisticToDatamart(DMStatisticSections.OpenPacketRequestKindForm)
+        SendStatisticToDatamart(DMStatisticSections.ClickBankPacketRequestKind)
         Using ofrm As New GARTARO.PacketRequest.Forms.PacketRequestKindForm(PathHelper.FormsPath)
             ofrm.PacketRequestKind = kind
             ofrm.ShowDialog(_owner)

@@ -255,7 +255,7 @@ Namespace ManagerProcedureForms
 
             ' The statistic is sent before the start, so it is counted even if the process then
             ' fails to start.
-            SendStatistic(Interop.Datamart.DMStatisticSections.PreMail)
+            SendStatistic(Interop.Datamart.DMStatisticSections.StartMIRENORUtilFromCreditorMeetingsNotifications)
 
             Dim procStartInfo As ProcessStartInfo = New ProcessStartInfo
 

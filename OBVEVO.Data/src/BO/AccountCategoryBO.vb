@@ -67,12 +67,12 @@ Namespace BO
         End Sub
 
         ''' <summary>
-        ''' The id of the expense kind a team member's costs are booked under: the kind of that
-        ''' name in the list, added to the expenses when the list has none.
+        ''' The expense kind a team member's costs are booked under: the kind of that name in the
+        ''' list, added to the expenses when the list has none.
         ''' </summary>
-        Public Shared Function GetIdForManProcTeamByCategoryName(ByVal name As String, ByVal ds As AccountDS) As Guid
+        Public Shared Function GetIdForManProcTeamByCategoryName(ByVal name As String, ByVal ds As AccountDS) As AccountDS.AccountCategoryRow
             Dim found As AccountDS.AccountCategoryRow = ds.AccountCategory.FirstOrDefault(Function(c) Not c.Iscategory_nameNull() AndAlso String.Equals(c.category_name, name, StringComparison.OrdinalIgnoreCase))
-            Return If(found IsNot Nothing, found.category_id, Create(name, "E"))
+            Return If(found, GetById(Create(name, "E")).AccountCategory(0))
         End Function
 
     End Class
