@@ -262,7 +262,7 @@ Public Class MailOutController
         If DBCommon.ProcedureForPhysical(AMAState.ProcedureID) AndAlso Not Settings.Instance.UseOldPacketRequest Then
             Dim bridge As New PacketRequestBridge(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ManProcId, AMAState.ProcedureID, AMAState.MainForm)
             Dim requestForm = CType(GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, bridge, Nothing, False), GARTARO.PacketRequest.Forms.UnionPacketRequestExternal)
-            Using packetRequestForm = New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(requestForm, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.BankOutgoing)
+            Using packetRequestForm = New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(requestForm, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, OBVEVO.Domain.PacketRequest.PacketRequestKind.KO)
                 bridge.SetOwnerWindow(packetRequestForm)
 
                 If Not packetRequestForm.ShowDialog(AMAState.MainForm) = DialogResult.None Then

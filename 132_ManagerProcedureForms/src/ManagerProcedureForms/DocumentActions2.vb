@@ -149,7 +149,7 @@ Public Class DocumentActions2
 			Else
 				Dim bridge As New PacketRequestBridge(WorkspaceState.CurrentManagerId, state.DebtorID, state.ManProcId, state.ProcedureID, state.MainForm)
 				Dim packetRequestExternal = PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, bridge, SingleDocById(sonDoc), False)
-				Using unionPacketRequestForm = New UnionPacketRequestForm(packetRequestExternal, PathHelper.FormsPath, PacketRequestKind.Forced)
+				Using unionPacketRequestForm = New UnionPacketRequestForm(packetRequestExternal, PathHelper.FormsPath, PacketRequestKind.KO)
 					' The bridge receives the union form as its owner before the form is shown.
 					bridge.SetOwnerWindow(unionPacketRequestForm)
 					unionPacketRequestForm.ShowDialog(state.MainForm)

@@ -938,7 +938,7 @@ Public Class ReportPreviewBridge
         ' A separate connection is opened from configuration and closed after the check.
         Using connect As IDbConnection = GARTARO.DBHelpers.DbConnectionUtils.GetAndOpenConnectionByConfig()
             ' Only tasks that are processing or queued count as running background tasks.
-            res = GARTARO.BackgroundTasks.DAO.BackgroundTasksDAO.HaveBackgroundTasks(connect, {OBVEVO.Domain.BackgroundTasks.TaskCurrentStatusType.Processing, OBVEVO.Domain.BackgroundTasks.TaskCurrentStatusType.Queued})
+            res = GARTARO.BackgroundTasks.DAO.BackgroundTasksDAO.HaveBackgroundTasks(connect, {OBVEVO.Domain.BackgroundTasks.TaskCurrentStatusType.Executing, OBVEVO.Domain.BackgroundTasks.TaskCurrentStatusType.Waiting})
         End Using
         Return res
     End Function

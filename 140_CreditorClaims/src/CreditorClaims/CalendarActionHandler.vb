@@ -170,7 +170,7 @@ Public Class CalendarActionHandler
                 ' after ShowDialog returns.
                 Using formPacketRequest = New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(packetRequestFormExternal,
                                                                                              Helpers.PathHelper.FormsPath,
-                                                                                             PacketRequestKind.F1CalcSrokPosition)
+                                                                                             PacketRequestKind.KO)
                     ' The owner is set before ShowDialog so that windows raised through the host
                     ' are parented to this dialog.
                     guiExternal.SetOwner(formPacketRequest)

@@ -127,7 +127,7 @@ Namespace CreditorClaims
                 OBVEVO.Data.DB.g_Connection, bridge, Nothing, False)
 
             Using frm = New GARTARO.PacketRequest.Forms.UnionPacketRequestForm(PacketRequestExternal, OBVEVO.WebForms.Helpers.PathHelper.FormsPath,
-                                                                OBVEVO.Domain.PacketRequest.PacketRequestKind.Bankruptcy)
+                                                                OBVEVO.Domain.PacketRequest.PacketRequestKind.Bank)
                 ' The host bridge was built with the caller's form. It is handed the
                 ' packet-request form only now, because that form does not exist until this Using
                 ' block.

@@ -435,7 +435,7 @@ Namespace CreditorClaims
                 Dim bridge As UnionPacketRequestExternal = DirectCast(PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, spousesPacketBridge, Nothing, True), UnionPacketRequestExternal)
                 controller.DoSendStatisticToDatamart(DMStatisticSections.UnionPacketRequest, Nothing)
 
-                Using unionFrm = New UnionPacketRequestForm(bridge, PathHelper.FormsPath, PacketRequestKind.SpousesPackage)
+                Using unionFrm = New UnionPacketRequestForm(bridge, PathHelper.FormsPath, PacketRequestKind.KO)
                     ' The host gets the dialog as its owner before it is shown. Using disposes the
                     ' form after ShowDialog returns.
                     spousesPacketBridge.SetOwner(unionFrm)

@@ -190,7 +190,7 @@ Partial Public Class UCProcedureSelector
                                                                               currentViewForm)
                             Dim packetRequestExternal As UnionPacketRequestExternal = PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, packetRequestBridge, Nothing, False)
 
-                            Using form = New UnionPacketRequestForm(packetRequestExternal, PathHelper.FormsPath, PacketRequestKind.New)
+                            Using form = New UnionPacketRequestForm(packetRequestExternal, PathHelper.FormsPath, PacketRequestKind.KO)
                                 ' ShowDialog blocks until the form closes, so the owner has to be
                                 ' handed to the bridge before it.
                                 packetRequestBridge.SetOwnerWindow(form)

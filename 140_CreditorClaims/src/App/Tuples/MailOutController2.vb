@@ -292,7 +292,7 @@ Public Class MailOutController2
             Dim bridge = New PacketRequestBridge(WorkspaceState.CurrentManagerId, AMAState.DebtorID, AMAState.ManProcId,
                                                          AMAState.ProcedureID, AMAState.MainForm)
             Dim toPacketRequest = CType(PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, bridge, Nothing, False), UnionPacketRequestExternal)
-            Using requestForm = New UnionPacketRequestForm(toPacketRequest, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, PacketRequestKind.Debtor)
+            Using requestForm = New UnionPacketRequestForm(toPacketRequest, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, PacketRequestKind.KO)
                 bridge.SetOwner(requestForm)
                 Dim result = requestForm.ShowDialog(AMAState.MainForm)
                 ' The new form skips the refresh only when its result is None. The legacy form

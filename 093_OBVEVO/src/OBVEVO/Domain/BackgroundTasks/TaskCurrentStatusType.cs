@@ -38,6 +38,12 @@ namespace OBVEVO.Domain.BackgroundTasks
         /// <summary>
         /// Отменена
         /// </summary>
-        Canceled
+        Canceled,
+
+        /// <summary>
+        /// Completed with a warning: a status the program's background-task view waits on like
+        /// Completed (no copy of this list held it; 7 collides with no other status).
+        /// </summary>
+        CompletedWithWarning
     }
 }
