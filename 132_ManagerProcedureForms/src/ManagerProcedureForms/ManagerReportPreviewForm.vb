@@ -659,7 +659,7 @@ Namespace ManagerProcedureForms
                                 OBVEVO.Common.Settings.Instance.ShowWarningAboutCheckingDataReport = Not warningMbox.DontShowAgain
                             End If
 
-                            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, managerProcedureData.manproc_id, DMStatisticSections.ConfigureTerminology_A, Nothing)
+                            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, managerProcedureData.manproc_id, DMStatisticSections.FormManagerReportPreviewChangeDateNotificationOkClick, Nothing)
                         End If
                     End If
                     Return JsonConvert.SerializeObject(reportDate)
@@ -1115,7 +1115,7 @@ Namespace ManagerProcedureForms
                     Directory.Delete(folderForShapes, True)
                 End If
 
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Generating_docs, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewOpenMSWord, Nothing)
             Catch ex As Exception
                 ' Any failure is shown in the progress window, and the path stays empty. Callers
                 ' must treat an empty path as no document.
@@ -1722,7 +1722,7 @@ Namespace ManagerProcedureForms
                 'Переделываем путь на новый
                 htmlString = Path.Combine(pathAfterCopy, Path.GetFileName(htmlString))
                 ShowProgressMessage("Открываем файл с отчетом")
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Generating_docs, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewOpenMSWord, Nothing)
             Catch ex As Exception
                 htmlString = String.Empty
                 ShowProgressError(Me, ex.Message, ex)

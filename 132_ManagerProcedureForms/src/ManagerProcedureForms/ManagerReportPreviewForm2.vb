@@ -1319,7 +1319,7 @@ Public Class ManagerReportPreviewForm2
                                             args.Data, False, "")
 
             Dim controller = DirectCast(AMABaseController.Instance, MainController)
-            controller.DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewOpenMSWord)
+            controller.DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewOpenMSWord32700)
             Dim analytic As GoogleAnalytics = GoogleAnalytics.Instance
             analytic.SendAction("Превью отчета (главная форма).", "Открыть в MS Word превью отчет", "Открыть в MS Word превью отчет")
         Catch ex As Exception

@@ -647,8 +647,6 @@ namespace Interop.Datamart
         sCreateEFRSBSZFDocFL,
         Совкомбанк,
         Export_XML,
-        Generating_docs,
-        ConfigureTerminology_A,
         ReplicaFinished,
         Финансовый_анализ,
         ClaimRegistration_INNColumnEnabled,
