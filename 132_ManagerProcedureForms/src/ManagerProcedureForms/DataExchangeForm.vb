@@ -476,7 +476,7 @@ Namespace ManagerProcedureForms
                 ManagerDataExchangeBO.UpdateAcceptStatusByManagerId(managerDataExchangeRow, Nothing, Nothing)
 
                 If (managerDataExchangeRow.is_accept_access AndAlso IsNeedStatistic) Then
-                    SendToDatamart(DMStatisticSections.SharingAccessToOtherProcedures)
+                    SendToDatamart(DMStatisticSections.DataTransferAcceptGaltenorOffert)
                     IsNeedStatistic = False
                 End If
 

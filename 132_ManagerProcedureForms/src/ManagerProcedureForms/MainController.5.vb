@@ -220,7 +220,7 @@ Partial Public Class MainController
     End Sub
 
     Private Sub SendUserRoleStatistic()
-        DoSendStatisticToDatamart(DMStatisticSections.DMS_UserPermissions, Nothing)
+        DoSendStatisticToDatamart(DMStatisticSections.ProjectGroupChangeUserRole, Nothing)
     End Sub
 
     Public Sub CreateOfflineDatabase()
@@ -251,7 +251,7 @@ Partial Public Class MainController
             ' The local path is switched only after the dialog confirms.
             OBVEVO.Data.DB.SetLocalDBPath(localDBFolder._workingFolder)
             RestoreMainDatabaseState()
-            DoSendStatisticToDatamart(DMStatisticSections.DMS_WorkOutOnPublicInternet_KeepWorkLocal, Nothing)
+            DoSendStatisticToDatamart(DMStatisticSections.StartMSAccessReplica, Nothing)
         Else
             ' Cancelling turns the background exchange, disabled above, back on from the user's
             ' settings.
@@ -274,7 +274,7 @@ Partial Public Class MainController
         ' AndAlso skips the question when there is no connection. CheckMainDatabaseAccess has
         ' already shown its own warning.
         If CheckMainDatabaseAccess() AndAlso Alert.YesNo(AMAState.MainForm, "Начать процесс синхронизации сейчас?") Then
-            DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.DMS_LocalDB_Start_Synchronization)
+            DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.ReturnFromReplicaDBWithSync)
             ReturnToMainDatabase()
         End If
 

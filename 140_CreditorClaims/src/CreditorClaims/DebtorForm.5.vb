@@ -406,7 +406,7 @@ Partial Public Class DebtorForm
                     Dim inn As String = dsRow.inn
                     Dim ogrn As String = dsRow.ogrn
                     Dim snils As String = dsRow.snils
-                    Interop.Datamart.DMStatisticSender.Instance.SendStatistic(inn, ogrn, snils, Interop.Datamart.DMStatisticSections.DebtorDeregistered)
+                    Interop.Datamart.DMStatisticSender.Instance.SendStatistic(inn, ogrn, snils, Interop.Datamart.DMStatisticSections.SetCheckboxOnRegistrationByDeathReason)
                 End If
             End If
         End If

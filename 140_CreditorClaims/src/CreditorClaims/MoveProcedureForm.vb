@@ -132,7 +132,7 @@ Public Class MoveProcedureForm
                     DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
         If isProcedureRI AndAlso isNewProcedureRD Then
             DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty,
-                                                     DMStatisticSections.MoveProcedureRDToUD)
+                                                     DMStatisticSections.MoveProcedureRItoRD)
         End If
         If isProcedureFZ AndAlso isNewProcedureRD Then
             DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty,
