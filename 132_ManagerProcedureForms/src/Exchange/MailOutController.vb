@@ -781,7 +781,7 @@ Public Class MailOutController
               any OrElse _
               Alert.YesNo(AMAState.MainForm, msg & "Создать реестр исходящей корреспонденции из " & idList.Count & " документа(ов)?")
         Else
-            Using form As New MailRegistryConfirmForm(idList.Count, rows.Count, msg)
+            Using form As New CreditorClaims.MailOutLogForm(idList.Count, rows.Count, msg)
                 confirm = (form.ShowDialog(AMAState.MainForm) = DialogResult.OK)
             End Using
         End If
@@ -808,18 +808,18 @@ Public Class MailOutController
 
             SelectRegistryRow(registryNumber)
 
-            Dim docDateTimeFormForm As New MailOutProps.FormConfirmDocDateTime(AMAState.ManProcId, resId, CreditorClaims.WorkspaceState.CurrentUser.Id, False, True)
-            If (docDateTimeFormForm.ShowDialog(AMAState.MainForm) = DialogResult.Cancel And Not docDateTimeFormForm.Saved) Then
+            Dim docDateTimeFormForm As New MailRegistryForms.MailRegistryForm(AMAState.ManProcId, resId, CreditorClaims.WorkspaceState.CurrentUser.Id, False, True)
+            If (docDateTimeFormForm.ShowDialog(AMAState.MainForm) = DialogResult.Cancel And Not docDateTimeFormForm.IsNoReturnEnabled) Then
                 MailOutBO.DeleteFromMailRegistry(resId, AMAState.ManProcId)
-                If docDateTimeFormForm.newTransactionId <> Guid.Empty Then
-                    AccountTransactionBO.Delete(New Guid() {docDateTimeFormForm.newTransactionId}, Nothing)
+                If docDateTimeFormForm.PublicRecordId <> Guid.Empty Then
+                    AccountTransactionBO.Delete(New Guid() {docDateTimeFormForm.PublicRecordId}, Nothing)
                 End If
                 MailRegistryBO.Delete(resId, AMAState.ManProcId)
                 DoCommand("Refresh")
                 Return
             Else
-                If docDateTimeFormForm.NeedOpenReestrProperties Then
-                    Global.Assembly.Views.MailRegistryController.MailRegistryControllerInstance.ShowMailRegistryProps(AMAState.ManProcId, resId)
+                If docDateTimeFormForm.IsSaveRequired Then
+                    Global.Collections.MailRegistryController.MailRegistryControllerInstance.GenerateRussianPostFile(AMAState.ManProcId, resId)
                 End If
             End If
 
