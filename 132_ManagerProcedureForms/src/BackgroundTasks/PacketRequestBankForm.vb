@@ -10,6 +10,7 @@ Imports log4net
 Imports Newtonsoft.Json
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Common.CS.UI.Dialogs
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
@@ -250,9 +251,9 @@ Namespace BackgroundTasks
 
             With CType(AMABaseController.Instance, MainController)
                 If operationType = 1 Then
-                    .DoSendStatisticToDatamart(DMStatisticSections.PrintClosingBnyLOt, Nothing)
+                    .DoSendStatisticToDatamart(DMStatisticSections.Generating_requests_to_bank_for_requesting_information_and_closure_accounts, Nothing)
                 Else
-                    .DoSendStatisticToDatamart(DMStatisticSections.PrintInfoBnyLot, Nothing)
+                    .DoSendStatisticToDatamart(DMStatisticSections.Generating_requests_to_bank_for_requesting_information, Nothing)
                 End If
             End With
 
@@ -260,7 +261,7 @@ Namespace BackgroundTasks
 
         Public Sub AddToMailOut(ByVal mailDataJSON As String) Implements IExternalPacketRequestBank.AddToMailOut
             Dim models = JsonConvert.DeserializeObject(Of RecipientsModel())(mailDataJSON)
-            recipientMailOutCreator.CreateRecipientMailOuts(models, True, False, String.Empty, PartyKind.Bank, MailOutOption.None, Nothing, Guid.Empty)
+            recipientMailOutCreator.CreateRecipientMailOuts(models, True, False, String.Empty, PartyKind.Bank, Global.App.Tuples.RequestDescriptionBuilder.SpouseRelation.None, Nothing, Guid.Empty)
         End Sub
 
         Public Sub SaveAsDoc(ByVal docNamesJson As String, ByVal bankCardNum As String, ByVal targetFolder As String, ByVal open As Boolean, ByVal isOneDoc As Boolean, ByVal addManagerPass As Boolean) Implements IExternalPacketRequestBank.SaveAsDoc
@@ -354,9 +355,9 @@ Namespace BackgroundTasks
                 BackgroundWorkerGenerationNotice.RunWorkerAsync(bankCardNum)
                 With CType(AMABaseController.Instance, MainController)
                     If operationType = 1 Then
-                        .DoSendStatisticToDatamart(DMStatisticSections.PrintClosingBnyDock, Nothing)
+                        .DoSendStatisticToDatamart(DMStatisticSections.Generate_requests_to_bank_and_close_accounts, Nothing)
                     Else
-                        .DoSendStatisticToDatamart(DMStatisticSections.PrintInfoBnyDock, Nothing)
+                        .DoSendStatisticToDatamart(DMStatisticSections.Generating_requests_to_bank_and_save, Nothing)
                     End If
                 End With
             End If
@@ -578,7 +579,7 @@ Namespace BackgroundTasks
                            Select Case formArgs.FormName
                                Case "OpenFolderDialog"
 
-                                   Dim dlg As FolderBrowserDialogEx = New FolderBrowserDialogEx
+                                   Dim dlg As OBVEVO.Common.CS.UI.Dialogs.FolderBrowserDialogEx = New OBVEVO.Common.CS.UI.Dialogs.FolderBrowserDialogEx
 
                                    dlg.ShowEditbox = True
 
@@ -657,7 +658,7 @@ Namespace BackgroundTasks
             Using bw As New BackgroundWorker
                 bw.WorkerSupportsCancellation = True
                 AddHandler bw.DoWork, AddressOf BwGeneratePDF_DoWork
-                Dim bwInputPrintArgs As New DocumentRequest()
+                Dim bwInputPrintArgs As New CreditorClaims.PacketDocumentRequest()
                 bwInputPrintArgs.DocNames = JsonConvert.DeserializeObject(Of List(Of String))(docNamesJson)
                 bwInputPrintArgs.PathToSave = pathToSave
                 bwInputPrintArgs.OpenAfterSave = openAfterSave
@@ -694,12 +695,12 @@ Namespace BackgroundTasks
         Private Sub SendStatisticAfterPrintReports()
             With CType(AMABaseController.Instance, MainController)
 
-                .DoSendStatisticToDatamart(DMStatisticSections.PrintAddressIntoFile, Nothing)
+                .DoSendStatisticToDatamart(DMStatisticSections.Generation_of_05_17_05_18_forms_for_competition_creditors, Nothing)
             End With
         End Sub
 
         Private Sub BwGeneratePDF_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs)
-            Dim bwInputPrintArgs = TryCast(e.Argument, DocumentRequest)
+            Dim bwInputPrintArgs = TryCast(e.Argument, CreditorClaims.PacketDocumentRequest)
             If bwInputPrintArgs IsNot Nothing Then
                 packageGenerator.Generate(bwInputPrintArgs)
             End If
@@ -926,7 +927,7 @@ Namespace BackgroundTasks
         Public Sub OnAddManagerSign() Implements IExternalPacketRequestBank.OnAddManagerSign
             With CType(AMABaseController.Instance, MainController)
 
-                .DoSendStatisticToDatamart(DMStatisticSections.AddManagerSign, Nothing)
+                .DoSendStatisticToDatamart(DMStatisticSections.PacketRequestBanksAddManagerSign, Nothing)
 
             End With
         End Sub

@@ -11,6 +11,7 @@ Imports Interop.Instruction
 Imports log4net
 Imports OBVEVO.Analytics
 Imports OBVEVO.Common
+Imports Common = OBVEVO.Common
 Imports OBVEVO.Common.CS.Sys
 Imports OBVEVO.Data
 Imports OBVEVO.Data.DBCommon
@@ -61,7 +62,7 @@ Partial Public Class MainController
             End If
         End If
 
-        Me.DoSendStatisticToDatamart(DMStatisticSections.sEFRSBCommonMessage, Nothing)
+        Me.DoSendStatisticToDatamart(DMStatisticSections.EfrsbSendNotImplementedMessage, Nothing)
         ' When decisionType is Nothing, an empty string is passed as the decision id.
         OBVEVO.Interop.Elrolor.DoElrolorUnimplementedMessage(AMAState.MainForm, AMAState.ManProcId, Global.Interop.Elrolor.Controller.ControllerEFRSB.GetMessageTypeFromForm(messageType.db_value), If(decisionType Is Nothing, String.Empty, decisionType.id))
     End Sub
@@ -157,11 +158,11 @@ Partial Public Class MainController
         Dim sendToImportFromExcel = New ImportAccountTransactions(AMAState.MainForm)
         ' The "started" statistic is sent before the dialog opens, even if the user cancels. The
         ' second statistic is sent only after a non-cancelled import.
-        DoSendStatisticToDatamart(DMStatisticSections.sAdd1CTransactionsFromExcel, Nothing)
+        DoSendStatisticToDatamart(DMStatisticSections.ImportAccountTransactions, Nothing)
         If sendToImportFromExcel.Import(AMAState.ManProcId) = DialogResult.Cancel Then
             Return
         End If
-        DoSendStatisticToDatamart(DMStatisticSections.sStartImportTransactionsFromExcel, Nothing)
+        DoSendStatisticToDatamart(DMStatisticSections.ImportIncomesOutcomesFromExcel, Nothing)
         DoCommand("Refresh")
     End Sub
 
@@ -185,7 +186,7 @@ Partial Public Class MainController
         End If
 
         Dim bridge = New ContactLookupBridge()
-        DoSendStatisticToDatamart(DMStatisticSections.sImportingBankExtract, Nothing)
+        DoSendStatisticToDatamart(DMStatisticSections.ImportBankStatement, Nothing)
         Dim formLoading = New GARTARO.Data.CS.ImportBankStatement.Forms.FormLoadingBankStatement(Global.CreditorClaims.WorkspaceState.CurrentUser.Id, AMAState.ManProcId, DB.g_Connection, bridge)
         formLoading.StartPosition = FormStartPosition.CenterParent
         Dim screenName As String = "Импорт банковской выписки"
@@ -195,7 +196,7 @@ Partial Public Class MainController
         ' OK refreshes the view. Retry switches to the bank extracts orders command instead. Any
         ' other result does neither.
         If result = DialogResult.OK Then
-            DoSendStatisticToDatamart(DMStatisticSections.sEndingImportBankExtract, Nothing)
+            DoSendStatisticToDatamart(DMStatisticSections.ImportBankStatementAcceptOperations, Nothing)
             DoCommand("Refresh")
         ElseIf result = DialogResult.Retry Then
             DoCommand("BankExtractsOrders")
@@ -227,7 +228,7 @@ Partial Public Class MainController
                 Return
             End If
         End If
-        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.sImportKM, Nothing)
+        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ImportKMFromExcel, Nothing)
         sendToImportKM = New OBVEVO.Interop.ImportObjectsKM(AMAState.MainForm)
         If sendToImportKM.Import(AMAState.ManProcId) = DialogResult.Cancel Then
             Return
@@ -244,7 +245,7 @@ Partial Public Class MainController
                 Return
             End If
         End If
-        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.sImportNDS, Nothing)
+        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ImportNDSFromExcel, Nothing)
         sendToImportNDS = New OBVEVO.Interop.ImportNDS(AMAState.MainForm)
         If sendToImportNDS.Import(AMAState.ManProcId) = DialogResult.Cancel Then
             Return
@@ -261,7 +262,7 @@ Partial Public Class MainController
                 Return
             End If
         End If
-        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.sImportCash, Nothing)
+        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ImportCashFromExcel, Nothing)
         sendToImportCash = New OBVEVO.Interop.ImportCash(AMAState.MainForm)
 
         If sendToImportCash.Import(AMAState.ManProcId) = DialogResult.Cancel Then
@@ -279,7 +280,7 @@ Partial Public Class MainController
                 Return
             End If
         End If
-        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.sImportDebtsDebtor, Nothing)
+        DirectCast(Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ImportDebtorDebtFromExcel, Nothing)
         sendToImportDebts = New OBVEVO.Interop.ImportDeptorsDebt(AMAState.MainForm)
         If sendToImportDebts.Import(AMAState.ManProcId) = DialogResult.Cancel Then
             Return
@@ -404,7 +405,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowWorkCalendar()
-        DoSendStatisticToDatamart(DMStatisticSections.sWorkCalendar, Nothing)
+        DoSendStatisticToDatamart(DMStatisticSections.OpenCalendar, Nothing)
         Dim workCalendarExternal As WorkCalendar.WorkCalendarExternal = New WorkCalendar.WorkCalendarExternal()
 
         Dim formWorkCalendar As WorkCalendar.Forms.FormWorkCalendar = New WorkCalendar.Forms.FormWorkCalendar(workCalendarExternal)
@@ -558,7 +559,7 @@ Partial Public Class MainController
             Alert.Info(AMAState.MainForm, "Данный функционал не доступен для редакции ЛАЙТ")
             Exit Sub
         Else
-            DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.sTaskManagerMassPay)
+            DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.MassiveRepaymentLivingWages)
 
             Dim bridge As New LivingWageRepaymentBridge
             Dim addingCreditorsLoop = New FormMassiveRepayments(bridge, Nothing)
@@ -617,7 +618,7 @@ Partial Public Class MainController
     End Sub
 
     Private Sub OnProjectGroupAdded()
-        Me.DoSendStatisticToDatamart(DMStatisticSections.sAddProjectGroup, Nothing)
+        Me.DoSendStatisticToDatamart(DMStatisticSections.ProjectGroupCreate, Nothing)
     End Sub
 
     Private Sub OpenMainWindow()

@@ -203,7 +203,7 @@ Partial Public Class MainController
         m_Inst = New OBVEVO.ElectrSKController(View, Me)
         AMAState.ContentView = New OBVEVO.ElectroSKContentView()
         ' The statistic is sent before the view loads, so it is recorded even if loading fails.
-        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ElectroSKProcSelect, Nothing)
+        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ReskOpenElectroSK, Nothing)
         LoadContentView()
     End Sub
 
@@ -267,7 +267,7 @@ Partial Public Class MainController
 
     Public Sub ShowAuction2Section()
         ' Auction2 is counted on every entry, whether from the menu or from the old-section offer.
-        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.Auction2Select, Nothing)
+        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.OpenAuction2Section, Nothing)
 
         AMAState.CurrentSection = "Auction2"
         m_Inst = New OBVEVO.Auction2Controller(View)
@@ -619,7 +619,7 @@ Partial Public Class MainController
 
         ' The statistic is sent before the dialog opens, so it is counted even when the user
         ' cancels.
-        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.BankruptcyPetitionPhysical, Nothing)
+        DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.FormBankruptcyPettitionPhysical, Nothing)
 
         formBankruptcyPetitionPhysical.ShowDialog(AMAState.MainForm)
         If formBankruptcyPetitionPhysical.DialogResult = Windows.Forms.DialogResult.OK Then
@@ -657,7 +657,7 @@ Partial Public Class MainController
 
                     ' The statistic is sent only after Process.Start has returned without
                     ' throwing.
-                    DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SigningClue, Nothing)
+                    DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.OpenSignUtil, Nothing)
 
                     isInstalled = True
                 End If
@@ -724,7 +724,7 @@ Partial Public Class MainController
             Try
                 System.Diagnostics.Process.Start(MIRENORAppPath)
                 ' The statistic is sent only when the launch did not throw.
-                SendDatamartStatistic("", "", "", Interop.Datamart.DMStatisticSections.MIRENORAppStart)
+                SendDatamartStatistic("", "", "", Interop.Datamart.DMStatisticSections.OpenMIRENORUtilFromAMAMenu)
             Catch ex As Exception
                 Alert.Error("Произошла ошибка при запуске утилиты подготовки писем для Почты России", ex, Nothing)
                 Exit Sub

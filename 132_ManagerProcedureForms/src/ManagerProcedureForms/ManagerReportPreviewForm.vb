@@ -31,6 +31,7 @@ Imports Newtonsoft.Json
 Imports OBVEVO.Analytics
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Common.CS.Providers
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
@@ -518,7 +519,7 @@ Namespace ManagerProcedureForms
             ' Only this exact lowercase type value sends a statistic. Every other value is ignored
             ' without error.
             If auType = "исключенияизкм" Then
-                controller.DoSendStatisticToDatamart(DMStatisticSections.ContictDebtors_A, Nothing)
+                controller.DoSendStatisticToDatamart(DMStatisticSections.ReasonExcludedFromKMInReportAU, Nothing)
             End If
         End Sub
 
@@ -638,7 +639,7 @@ Namespace ManagerProcedureForms
                     ' If the text does not parse, TryParse sets reportDate to Date.MinValue, and
                     ' that value is returned to the page.
                     Date.TryParse(mdb.ReportDateText, reportDate)
-                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, managerProcedureData.manproc_id, DMStatisticSections.AU_DifOfReportStart, Nothing)
+                    DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, managerProcedureData.manproc_id, DMStatisticSections.PreviewReportAuOnDate, Nothing)
 
                     ' The warning is shown only while the setting is on and the chosen date is not
                     ' today.
@@ -658,7 +659,7 @@ Namespace ManagerProcedureForms
                                 OBVEVO.Common.Settings.Instance.ShowWarningAboutCheckingDataReport = Not warningMbox.DontShowAgain
                             End If
 
-                            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, managerProcedureData.manproc_id, DMStatisticSections.ConfigureTerminology_A, Nothing)
+                            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, managerProcedureData.manproc_id, DMStatisticSections.FormManagerReportPreviewChangeDateNotificationOkClick, Nothing)
                         End If
                     End If
                     Return JsonConvert.SerializeObject(reportDate)
@@ -837,7 +838,7 @@ Namespace ManagerProcedureForms
                                     ' This dialog is owned by the main application window, not by
                                     ' the preview form.
                                     If DialogResult.OK = fo.ShowDialog(DirectCast(AMABaseController.Instance, MainController).AMAState.MainForm) Then
-                                        DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, DMStatisticSections.ConfigureCriteria_A, Nothing)
+                                        DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manProcId, DMStatisticSections.FormManagerReportSettingsOkPressed, Nothing)
 
                                         ' Results are taken from the dialog before they are
                                         ' converted for the page, so the petition section sent
@@ -1114,7 +1115,7 @@ Namespace ManagerProcedureForms
                     Directory.Delete(folderForShapes, True)
                 End If
 
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Generating_docs, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewOpenMSWord, Nothing)
             Catch ex As Exception
                 ' Any failure is shown in the progress window, and the path stays empty. Callers
                 ' must treat an empty path as no document.
@@ -1495,7 +1496,7 @@ Namespace ManagerProcedureForms
         ''' Действия на нажатие кнопки в окне выбора адресата
         ''' </summary>
         Public Sub OnClickSelectDocumentRecipient() Implements IManagerReportPreviewExternal.OnClickSelectDocumentRecipient
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SelectAdresseForStoringDebtorNotification_A, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewRecipients, Nothing)
         End Sub
 
         ''' <summary>
@@ -1721,7 +1722,7 @@ Namespace ManagerProcedureForms
                 'Переделываем путь на новый
                 htmlString = Path.Combine(pathAfterCopy, Path.GetFileName(htmlString))
                 ShowProgressMessage("Открываем файл с отчетом")
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Generating_docs, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewOpenMSWord, Nothing)
             Catch ex As Exception
                 htmlString = String.Empty
                 ShowProgressError(Me, ex.Message, ex)
@@ -1794,7 +1795,7 @@ Namespace ManagerProcedureForms
             CloseProgress()
 
             ' This statistic is sent whether or not the PDF was produced.
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.Pasport_ArbUpravlPDF_A, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ManagerReportPDF, Nothing)
         End Sub
 
         Private Sub EditReportDocument(reportId As String, saveToDefault As Boolean, Optional reportPath As String = Nothing)

@@ -19,6 +19,7 @@ Imports GARTARO.PacketRequest.Core.Interfaces
 Imports GARTARO.PacketRequest.Factory
 Imports GARTARO.PacketRequest.Forms.Interfaces
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports Interop.Instruction
 Imports Interop.Mimelio
 Imports log4net
@@ -407,7 +408,7 @@ Public Class PacketRequestBridge
         End If
 
         ' Отправим статистику в Datamart
-        SendStatisticToDatamart(DMStatisticSections.StartMirenorUtility)
+        SendStatisticToDatamart(DMStatisticSections.StartMIRENORUtilFromPacketRequest)
 
         Dim startInfo = New ProcessStartInfo()
         startInfo.FileName = utilityPath
@@ -990,9 +991,9 @@ Public Class PacketRequestBridge
             Dim formDialogResult = formDigitalCertificates.ShowDialog(_owner)
             If formDialogResult = DialogResult.OK Then
                 selectedCertificate = formDigitalCertificates.SelectedCertificate
-                SendStatisticToDatamart(DMStatisticSections.CreateDocSign)
+                SendStatisticToDatamart(DMStatisticSections.UnionPacketRequestZipSignature)
             ElseIf formDialogResult = DialogResult.Ignore Then
-                SendStatisticToDatamart(DMStatisticSections.CreateDocUnsign)
+                SendStatisticToDatamart(DMStatisticSections.UnionPacketRequestZipWithoutSignature)
                 Return DigitalSignatureWithoutSignature
             Else
                 Return Nothing
@@ -1086,7 +1087,7 @@ Public Class PacketRequestBridge
     End Function
     Public Function OpenPacketRequestKindForm(Optional kind As PacketRequestKind = PacketRequestKind.KO) As PacketRequestKind Implements IPacketRequestBridge.OpenPacketRequestKindForm
 
-        SendStatisticToDatamart(DMStatisticSections.OpenPacketRequestKindForm)
+        SendStatisticToDatamart(DMStatisticSections.ClickBankPacketRequestKind)
         Using ofrm As New GARTARO.PacketRequest.Forms.PacketRequestKindForm(PathHelper.FormsPath)
             ofrm.PacketRequestKind = kind
             ofrm.ShowDialog(_owner)

@@ -7,6 +7,7 @@ Imports GARTARO.Domain
 Imports GARTARO.UserPermission
 Imports Docum.Controllers
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports log4net
 Imports OBVEVO.Analytics
 Imports OBVEVO.Common
@@ -270,7 +271,7 @@ Partial Public Class ActionDocumentForm
         LogsController.AddInfoToLogAboutGenerationDocument(_managerProcedureId, _projectGroupId, GetSelectedDocument.name, file, GetSelectedDocument.document_id, _
                                                             Logs.ActionType.GenerateDocument, Logs.SectionType.Documents, "Document")
 
-        SendDatamartStatistic(DMStatisticSections.CreateServiceDocument)
+        SendDatamartStatistic(DMStatisticSections.FormActionPropsGenerateDocumentFromOpenXML)
     End Sub
 
     Private Shared Sub SendDatamartStatistic(section As Interop.Datamart.DMStatisticSections)
@@ -354,11 +355,11 @@ Partial Public Class ActionDocumentForm
             End If
 
             If _isReportReady Then
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentTechnicalReport, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormActionPropsSetPostalAddressAndOpenDocument, Nothing)
             End If
 
             If _emailChanged Then
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreateDocumentOperationalReport, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormActionPropsSetContactEmailAndOpenDocument, Nothing)
             End If
 
             If HasPropsOne Then

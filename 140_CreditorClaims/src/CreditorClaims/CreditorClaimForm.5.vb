@@ -4,6 +4,7 @@ Imports GARTARO.Common.CS
 Imports GARTARO.Domain
 Imports GARTARO.UserPermission
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports OBVEVO.Analytics
 Imports OBVEVO.Common
 Imports OBVEVO.Common.Validation
@@ -478,7 +479,7 @@ Namespace CreditorClaims
                 appController.DoSendStatisticToDatamart(DMStatisticSections.CreditorClaims, Nothing)
                 ' FormMode 50 is also counted as a pawn certificate.
                 If FormMode = 50 Then
-                    appController.DoSendStatisticToDatamart(DMStatisticSections.PawnCertificates, Nothing)
+                    appController.DoSendStatisticToDatamart(DMStatisticSections.CreditorClaimPawnTab, Nothing)
                 End If
 
                 ClaimId = cl.claim_id

@@ -4,6 +4,7 @@ Imports GARTARO.Domain
 Imports GARTARO.Subsidiary
 Imports GARTARO.Subsidiary.Forms.Models
 Imports Interop.Datamart
+Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports log4net
 Imports Newtonsoft.Json
 Imports OBVEVO.Common
@@ -246,7 +247,7 @@ Namespace ManagerProcedureForms
         Private Shared Sub SendUserProcedureStatistic(procedureTypeId As Guid)
             ' The statistic is sent only for user procedure types, with no payload.
             If DBCommon.IsUserProcedureType(procedureTypeId) Then
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.UserProcedureCreated, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.RegisteringCustomProcedure, Nothing)
             End If
         End Sub
     End Class

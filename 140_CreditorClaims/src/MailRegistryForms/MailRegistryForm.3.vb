@@ -636,7 +636,7 @@ Namespace MailRegistryForms
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
                                                                                              Interop.Datamart.DMStatisticSections.
-                                                                                                 OrderedParcel)
+                                                                                                 FormMailRegistrySaveMailTypeOrderedParcel)
                 End Select
             End If
 

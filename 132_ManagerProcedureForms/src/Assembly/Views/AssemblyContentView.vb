@@ -11,6 +11,7 @@ Imports ManagerProcedureForms
 Imports Newtonsoft.Json
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Domain
@@ -404,7 +405,7 @@ Namespace Assembly.Views
             modelForGenerateInDatamart.сохранитьКакАрхив = pdftimaster.сохранитьКакАрхив
             modelForGenerateInDatamart.сертификат = pdftimaster.сертификат
 
-            listMeetingParticipant = AssemblyController.BuildParticipantList(json)
+            listMeetingParticipant = AssemblyController.BuildMeetingParticipants(json)
             ' The Boolean named jsonManagerProcedureList sets both the batch flag at 365 and
             ' isFromIndividual. The two settings cannot differ for one run.
             isFromIndividual = jsonManagerProcedureList
@@ -503,7 +504,7 @@ Namespace Assembly.Views
         End Function
 
         Function GetLinkEfrsbMessageResultText() As String Implements IExternalElrolorSub.GetLinkEfrsbMessageResultText
-            Return AssemblyController.GetDataLinkText()
+            Return AssemblyController.GetEfrsbLinkText()
         End Function
 
         ''' <summary>
@@ -535,7 +536,7 @@ Namespace Assembly.Views
 
         Sub OpenRequestContractKommersant() Implements IExternalElrolorSub.OpenRequestContractKommersant
             _log.Warn("AssemblyContentView - начали IAssembly.OpenRequestContractKommersant")
-            AssemblyController.AttachNotificationDocument()
+            AssemblyController.OpenEfrsbDocument()
         End Sub
 
         'Добавление представителя
@@ -925,7 +926,7 @@ Namespace Assembly.Views
                                                                                                   StringUtils.ClearSnilsFormat(
                                                                                                       debtorInfo.SNILS),
                                                                                                   DMStatisticSections.
-                                                                                                      ElektronnyeKomitetyKreditorov)
+                                                                                                      CreateDatamartCommitteeAssembly)
 
                     Return resJson
                 End If
@@ -1133,7 +1134,7 @@ Namespace Assembly.Views
             _log.WarnFormat("AssemblyContentView - начали  IExternalMeetingNotification.GetContentData")
             ' Every input comes from fields set by SaveNotificationAsPDF. If the page calls this
             ' before that method has run, it gets an empty participant list and False flags.
-            Dim applicationFromDatamart As String = AssemblyController.A(listMeetingParticipant,
+            Dim applicationFromDatamart As String = AssemblyController.GetContentData(listMeetingParticipant,
                                                                          isFromIndividual, addQuestionManagerSign,
                                                                          modelForGenerateInDatamart.
                                                                              добавитьВДелопроизводство)
@@ -1167,7 +1168,7 @@ Namespace Assembly.Views
             ' One PDF per participant in the stored list. With an empty list nothing is saved, but
             ' the folder may still be opened and the statistic is still sent.
             For Each participant In listMeetingParticipant
-                AssemblyController.SaveNotificationAsPdf(debtor, jsonManagerProcedureList, modelForGenerateInDatamart,
+                AssemblyController.SaveNotificationFile(debtor, jsonManagerProcedureList, modelForGenerateInDatamart,
                                                          participant, Nothing, True)
             Next
             Progress.CloseP()
@@ -1176,7 +1177,7 @@ Namespace Assembly.Views
                 ' or missing path throws here, after the files are already saved.
                 Process.Start(modelForGenerateInDatamart.путьДоФХ)
             End If
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.UvedomleniyaOSobranii, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GenerateCreditorMeetingsNotificationInPDF, Nothing)
         End Sub
 
         ''' <summary>
@@ -1187,9 +1188,9 @@ Namespace Assembly.Views
                                                         jsonManagerProcedureList As String) _
             Implements IExternalMeetingNotification.GenerateReportForIndividualDocuments
             _log.WarnFormat("AssemblyContentView - начали  IExternalMeetingNotification.GenerateReportForIndividualDocuments")
-            AssemblyController.SaveNotificationLetters(debtor, model, modelForGenerateInDatamart,
+            AssemblyController.ExportNotificationLetters(debtor, model, modelForGenerateInDatamart,
                                                        listMeetingParticipant)
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.UvedomleniyaOSobranii, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GenerateCreditorMeetingsNotificationInPDF, Nothing)
         End Sub
 
         Private Sub SaveNotificationAsPDF_RunWorkerCompleted(sender As Object,

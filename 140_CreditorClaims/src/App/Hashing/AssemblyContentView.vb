@@ -12,6 +12,7 @@ Imports Interop.Instruction
 Imports Newtonsoft.Json
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Domain.CreditorMeetings
@@ -980,7 +981,7 @@ Namespace App.Hashing
                     _log.DebugFormat("......ЭлектроКК - идентификатор собрания: {0}", res)
                     _log.DebugFormat("...ЭлектроКК - Назначили заседание комитета кредиторов")
 
-                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(shortDebtorInfo.INN, shortDebtorInfo.OGRN, StringUtils.ClearSnilsFormat(shortDebtorInfo.SNILS), DMStatisticSections.DMSS_Meeting_of_creditors_Electronic_Creation)
+                    CType(AMABaseController.Instance, MainController).SendDatamartStatistic(shortDebtorInfo.INN, shortDebtorInfo.OGRN, StringUtils.ClearSnilsFormat(shortDebtorInfo.SNILS), DMStatisticSections.CreateDatamartCommitteeAssembly)
 
                     Return res
                 Else
@@ -1235,13 +1236,13 @@ Namespace App.Hashing
                 ' Opens путьДоФХ, which is not necessarily reportFolder.
                 Process.Start(_pdfModel.путьДоФХ)
             End If
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DMSS_Meeting_of_creditors_Notification_PDF, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GenerateCreditorMeetingsNotificationInPDF, Nothing)
         End Sub
 
         Public Sub GenerateReportForIndividualDocuments(reportFolder As String, reportName As String, reportFormat As String) Implements IExternalMeetingNotification.GenerateReportForIndividualDocuments
             Log.WarnFormat("AssemblyContentView - начали  IExternalMeetingNotification.GenerateReportForIndividualDocuments")
             AssemblyController.ExportNotificationLetters(reportFolder, reportName, _pdfModel, _participants)
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DMSS_Meeting_of_creditors_Notification_PDF, Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.GenerateCreditorMeetingsNotificationInPDF, Nothing)
         End Sub
 #End Region
 

@@ -1,6 +1,7 @@
 Imports System.Text
 Imports OBVEVO.Common
 Imports OBVEVO.Common.CS
+Imports WinAPIWrapper = OBVEVO.Common.CS.WinAPIWrapper
 Imports OBVEVO.Data
 Imports GARTARO.Data.CS.Maintenance
 Imports GARTARO.Data.CS.Maintenance.BO
@@ -717,7 +718,7 @@ Namespace OBVEVO.ServiceAdmin
                 Dim mc As New MaintenanceController(bridge, lastMngr)
 
                 ' The usage statistic is sent only when maintenance actually starts.
-                Global.Interop.Datamart.DMStatisticSender.Instance.SendStatistic("", "", "", Global.Interop.Datamart.DMStatisticSections.MaintanceAdmin)
+                Global.Interop.Datamart.DMStatisticSender.Instance.SendStatistic("", "", "", Global.Interop.Datamart.DMStatisticSections.MaintenanceStart)
 
                 mc.StartMaintenance(ms)
             End If
