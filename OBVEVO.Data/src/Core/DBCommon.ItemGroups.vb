@@ -207,6 +207,23 @@ Partial Module DBCommon
         ИнойОбъектБалансовойСтоимостьюНаБалансе = 94
         Income = 95
         cgStandard = 96
+        ''' <summary>
+        ''' The subgroups of a citizen's movable and real property the collateral selection (032
+        ''' SelectionCollateralPropertyController) describes with year and quantity, or with the address; no system
+        ''' row stands for them in the schema. 101 and 102 are skipped: their ids are the citizen's securities' and digital assets'.
+        ''' </summary>
+        JewelryAndMetal = 97
+        OtherProperty = 98
+        GunsSportingWeaponCells = 99
+        DogsAndAnimals = 100
+        RigsForLoading = 103
+        AgriculturalMachinery = 104
+        Sailing = 105
+        SportCare = 106
+        Apartment = 107
+        Dwelling = 108
+        ProductionFacility = 109
+        House = 110
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
