@@ -738,6 +738,8 @@ namespace Interop.Datamart
         ANKETA_PACEGE,
         SaveBidData,
         AttachFileToMailActionLog,
-        ManagerPrint
+        ManagerPrint,
+        // 032 GARTARO.Data.CS: the payment of the claims secured by a pledged item, confirmed
+        dmsBankruptcyEstateExpensesForSecuringCollateralProperty
     }
 }

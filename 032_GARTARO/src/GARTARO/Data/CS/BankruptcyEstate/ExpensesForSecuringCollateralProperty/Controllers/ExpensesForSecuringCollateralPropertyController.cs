@@ -155,7 +155,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
 
                 AccountDS.AccountRow accForOtherDistributionAccount =
                     AccountBO.GetAll(manProcId, transaction).Account.FirstOrDefault(a =>
-                        !a.Isaccount_groupNull() && a.account_group.Equals((int)AccountingGroupsEnum.ДругиеСчетаДляРасчетов));
+                        !a.Isaccount_groupNull() && a.account_group.Equals((int)AccountingGroupsEnum.OwnFoundsAU));
 
                 string managerNameRtrim =
                     ManagerBO.GetManagerName(
@@ -179,12 +179,12 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
                 DeptorAccountDS.DeptorAccountRow deptorAccount =
                     DeptorAccountBO.GetById(selectedAccountId, transaction).DeptorAccount.FirstOrDefault();
 
-                var accountingGroupsEnum = AccountingGroupsEnum.ПрочиеПоступления;
+                var accountingGroupsEnum = AccountingGroupsEnum.Mortgage;
 
                 // A postal debtor account switches the accounting group whose account the outcome
                 // is booked against.
-                if (deptorAccount != null && deptorAccount.account_type == (int)DeptorAccountTypes.Postal)
-                    accountingGroupsEnum = AccountingGroupsEnum.ЛицевойСчётВПочтовомОтделении;
+                if (deptorAccount != null && deptorAccount.account_type == (int)DBCommon.AccountTypeEnum.Main)
+                    accountingGroupsEnum = AccountingGroupsEnum.DebtorsFounds;
 
                 AccountDS.AccountRow accountDepositAccountRow = AccountBO //счет учетной группы
                     .GetByGroupAndManprocId(manProcId, accountingGroupsEnum, transaction).Account.FirstOrDefault();
@@ -293,7 +293,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
                         // the fallback outcome.
                         if (creditorClaim.Istransaction_idNull() || creditorClaim.transaction_id.Equals(Guid.Empty))
                         {
-                            newAccountTransaction.transaction_type = (int)TransactionTypeEnum.Outcome;
+                            newAccountTransaction.transaction_type = (int)DBCommon.AccountingTypeEnum.Outcome;
                             newAccountTransaction.payer = claimRow.Creditor;
                             newAccountTransaction.account_id = accountDepositAccountRow.account_id;
 
@@ -354,8 +354,8 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
                                         newAccountTransactionRecord.subcategory = newAccountTransaction.subcategory;
                                         newAccountTransactionRecord.notes = newAccountTransaction.notes;
                                         newAccountTransactionRecord.transaction_type =
-                                            (int)TransactionTypeEnum.Transfer; //Перенос д/с
-                                        newAccountTransaction.transaction_type = (int)TransactionTypeEnum.Transfer;
+                                            (int)DBCommon.AccountingTypeEnum.Transfer; //Перенос д/с
+                                        newAccountTransaction.transaction_type = (int)DBCommon.AccountingTypeEnum.Transfer;
 
                                         newAccountTransactionRecord.cur_claim_id = claimRow.Id;
                                         newAccountTransactionRecord.account_id = accountDepositAccountRow.account_id;
@@ -378,7 +378,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
                                 //Расходная запись д/с
                                 if (newAccountTransaction.Istransaction_typeNull())
                                 {
-                                    newAccountTransaction.transaction_type = (int)TransactionTypeEnum.Outcome;
+                                    newAccountTransaction.transaction_type = (int)DBCommon.AccountingTypeEnum.Outcome;
                                     newAccountTransaction.account_id = accountDepositAccountRow.account_id;
                                     if (deptorAccount != null)
                                         newAccountTransaction.deptor_account_id = deptorAccount.deptor_account_id;
