@@ -10,6 +10,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Globalization;
 using log4net;
+using Excel = Microsoft.Office.Interop.Excel;
 
 namespace GARTARO.Data.CS.Documents.RussianPostExcel
 {
