@@ -28,9 +28,9 @@ namespace GARTARO.Data.CS.RegisterInfo.DAO
                 // The two dialects differ only in quoting: the SQL OLE variant brackets the date
                 // column, the PostgreSQL variant writes it bare. On any other connection type
                 // InsertCommand is created with no text.
-                if (Common.IsConnectionSQLOLE(_conn))
+                if (Common.IsOleDbConnection(_conn))
                     InsertCommand.CommandText = "INSERT INTO MassRegister ( id, [date], type, manproc_id, appointment, item_id )Values (@register_id,@date,@type,@manproc_id,@appointment, @item_id)";
-                else if (Common.IsConnectionPostgreSQLOLE(_conn))
+                else if (Common.IsNpgsqlConnection(_conn))
                        InsertCommand.CommandText = "INSERT INTO MassRegister ( id, date, type, manproc_id, appointment, item_id )Values (@register_id,@date,@type,@manproc_id,@appointment, @item_id)";
                 UpdateCommand = conn.CreateCommand();
                 // Only appointment is updated; every other column of a register row stays as
