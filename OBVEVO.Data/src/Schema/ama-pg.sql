@@ -1980,3 +1980,15 @@ SELECT setval(pg_get_serial_sequence('projectgroup', 'project_group_id'), 1);
 -- A mail register's kind of shipment is the number of its category (simple, ordered, first-class
 -- letter, simple or ordered parcel), as the register forms write and read it.
 ALTER TABLE MailRegistry ALTER COLUMN mail_type TYPE smallint USING NULLIF(mail_type, '')::smallint;
+
+-- c032b
+-- The mass register's rows (032 MassiveRegisterDAO/BO): an item of a procedure with its date and appointment;
+-- the type is written empty.
+CREATE TABLE MassRegister (
+    id uuid NOT NULL PRIMARY KEY,
+    date timestamp,
+    type text,
+    manproc_id uuid,
+    appointment text,
+    item_id uuid
+);
