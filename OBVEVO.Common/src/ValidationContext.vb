@@ -118,9 +118,10 @@ Namespace Validation
             If ctl.Text = String.Empty OrElse Regex.IsMatch(ctl.Text, pattern) Then MarkValid(ctl) Else MarkError(ctl, message)
         End Sub
 
-        Public Sub ValidateStringOnly(ctl As Control)
+        Public Function ValidateStringOnly(ctl As Control) As Boolean
             ValidateRegEx(ctl, "^[\p{L}\s\-\.']*$", "Поле может содержать только буквы")
-        End Sub
+            Return ctl.Text = String.Empty OrElse Regex.IsMatch(ctl.Text, "^[\p{L}\s\-\.']*$")
+        End Function
 
         Public Sub ValidatePostIndex(ctl As Control)
             ValidateRegEx(ctl, "^\d{6}$", "Почтовый индекс должен состоять из 6 цифр")

@@ -84,15 +84,15 @@ Namespace CreditorClaims
             Dim enable = True
 
             Select Case commandId
-                Case AppCommands.ShowDocument
+                Case DocumentCommands.ShowDocument
                     enable = AMAState.IsSingle
-                Case AppCommands.Print
+                Case CommandNames2.PrintCommand
                     enable = AMAState.IsHasSelection
-                Case DocumentActions.PrintPlanAction.ActionId
+                Case DocumentActions.PrintPlanAction.Command
                     enable = AMAState.IsProcedureSelected
-                Case DocumentActions.NewTemplateAction.ActionID
+                Case DocumentActions.NewTemplateAction.Command
                     enable = AMAState.IsSingle
-                Case DocumentActions.DeleteAction.ActionId, AppCommands.BDelete
+                Case DocumentActions.DeleteAction.Command, BaseXceedListControl.Commands.BDelete
                     ' Delete needs at least one custom document in the selection, and the user
                     ' must be an admin or a manager of the current process.
                     enable = CustomDocuments.Count > 0 AndAlso (WorkspaceState.IsAdmin OrElse WorkspaceState.IsManagerForProcess(AMAState.ManProcId))
@@ -121,18 +121,18 @@ Namespace CreditorClaims
                 Try
                     Select Case commandId
 
-                        Case DocumentActions.NewTemplateAction.ActionID, AppCommands.BInsert
+                        Case DocumentActions.NewTemplateAction.Command, BaseXceedListControl.Commands.BInsert
                             CreateTemplateDocument()
-                        Case DocumentActions.DeleteAction.ActionId, AppCommands.BDelete
+                        Case DocumentActions.DeleteAction.Command, BaseXceedListControl.Commands.BDelete
                             DeleteDocuments()
 
                         ' Double-click and Enter take the same path as the Properties menu item.
-                        Case DocumentActions.ShowPropertiesAction.ActionId, AppCommands.DClick, AppCommands.BEnter
+                        Case DocumentActions.ShowPropertiesAction.Command, BaseXceedListControl.Commands.DClick, BaseXceedListControl.Commands.BEnter
                             ShowDocumentProperties()
 
-                        Case DocumentActions.PrintPlanAction.ActionId
+                        Case DocumentActions.PrintPlanAction.Command
                             PrintPlan()
-                        Case AppCommands.ServiceInstruction
+                        Case CommandNames4.ServiceInstruction
                             Process.Start(InstructionUrlHelper.GetUrl(InstructionUrlIds.ActionsDocuments))
 
                         Case Else
@@ -222,7 +222,7 @@ Namespace CreditorClaims
 
                 If df.ShowDialog(AMAState.MainForm) = DialogResult.OK Then
                     ' The grid is refreshed only when the dialog closes with OK.
-                    DoCommand(AppCommands.Refresh)
+                    DoCommand("Refresh")
                 End If
 
                 RemoveHandler df.btnOpen.Click, AddressOf TemplateDocumentData_CurrentItemChanged
@@ -275,7 +275,7 @@ Namespace CreditorClaims
                     BO.ActionDocumentBO.Delete(row.procedure_id, row.action_id, row.dd_document_id)
                 Next
 
-                DoCommand(AppCommands.Refresh)
+                DoCommand("Refresh")
 
             End If
 
@@ -299,7 +299,7 @@ Namespace CreditorClaims
                 ' AMAState.ManProcId. The refresh on the next line runs whether or not the attach
                 ' succeeded.
                 AddDocumentToAction(row.procedure_id, row.action_id, templateForm.DocumentID)
-                DoCommand(AppCommands.Refresh)
+                DoCommand("Refresh")
                 ' The editor opens only if the user asked for it and a group row exists for the
                 ' new document.
                 If templateForm.IsOpenDocument Then
@@ -315,7 +315,7 @@ Namespace CreditorClaims
             Dim warningMessage As String = Nothing
             ' If the attach fails and no warning text comes back, nothing is shown.
             If BO.ActionDocumentBO.AddDocumentToAction(procedureId, actionId, documentId, warningMessage) Then
-                DoCommand(AppCommands.Refresh)
+                DoCommand("Refresh")
             ElseIf Not String.IsNullOrEmpty(warningMessage) Then
                 Alert.Warning(AMAState.MainForm, warningMessage)
             End If

@@ -252,7 +252,7 @@ Namespace CreditorClaims
 
 		Private Overloads Function GetConfirmDataText(ByVal exposureData As ExposureRecipients,
 		                                              ByVal itemForBidding As IEnumerable(Of OBVEVO.Data.ItemListDS.ItemListRow)) As String
-			Dim messageResult As StringBuilder = New StringBuilder()
+			Dim messageResult As System.Text.StringBuilder = New System.Text.StringBuilder()
 			AddExposureInMessage(messageResult, exposureData)
 			messageResult.AppendLine()
 			messageResult.AppendLine()
@@ -307,7 +307,7 @@ Namespace CreditorClaims
 
 		Private Overloads Function GetConfirmDataText(ByVal exposureData As ExposureRecipients, ByVal totalCount As Integer,
 		                                              ByVal pledgedCount As Integer) As String
-			Dim messageResult As StringBuilder = New StringBuilder()
+			Dim messageResult As System.Text.StringBuilder = New System.Text.StringBuilder()
 			AddExposureInMessage(messageResult, exposureData)
 			' The three forms are given in the order GetWordEnding picks from according to
 			' totalCount. The first pair builds the agreement ending and the second builds the

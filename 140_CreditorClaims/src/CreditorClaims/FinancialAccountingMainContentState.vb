@@ -388,14 +388,14 @@ Namespace CreditorClaims
 
         Public Overrides ReadOnly Property PredefinedFilters() As System.Collections.IList
             Get
-                Dim list As New Collections.ArrayList
+                Dim list As New System.Collections.ArrayList
                 Return list
             End Get
         End Property
 
         Public Overrides ReadOnly Property SecondPredefinedFilters() As System.Collections.IList
             Get
-                Dim list As New Collections.ArrayList
+                Dim list As New System.Collections.ArrayList
                 Return list
             End Get
         End Property

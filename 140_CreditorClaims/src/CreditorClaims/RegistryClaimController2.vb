@@ -798,7 +798,7 @@ Namespace CreditorClaims
                 GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
                 ' Statistic section 152 is sent once per move, regardless of how many co-creditor
                 ' rows follow.
-                AMABaseController.Instance.DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
                 If ClaimRow.Isclaim_group_idNull = False Then
                     With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
                         For Each associRow As CreditorClaimRow In .CreditorClaim
@@ -830,7 +830,7 @@ Namespace CreditorClaims
             If Alert.YesNo(AMAState.MainForm, msg) Then
                 CreditorClaimBO.MoveToSecondQueue(ClaimRow)
                 GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
-                AMABaseController.Instance.DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
                 If ClaimRow.Isclaim_group_idNull = False Then
                     With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
                         For Each associRow As CreditorClaimRow In .CreditorClaim
@@ -933,7 +933,7 @@ Namespace CreditorClaims
                                                              child_registry_number,
                                                              child_claim_id0)
                     GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
-                    AMABaseController.Instance.DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
+                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
                     If ClaimRow.Isclaim_group_idNull = False Then
                         With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
                             ' By the time this is asked, the main row has already been moved.
@@ -1036,7 +1036,7 @@ Namespace CreditorClaims
                                                                                 frm0.MoveReason, frm0.IncludeDateReason, queue,
                                                                                 part, account_recording_id,
                                                                                 child_registry_number, child_claim_id0)
-                        AMABaseController.Instance.DoSendStatisticToDatamart(CType(153, DMStatisticSections), Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(153, DMStatisticSections), Nothing)
                         If ClaimRow.Isclaim_group_idNull = False Then
                             With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id,
                                                                                  ClaimRow.claim_id)
@@ -1145,15 +1145,15 @@ Namespace CreditorClaims
                     ' Usage is reported only when a column that was hidden at load is saved as
                     ' visible. All three columns report section 352.
                     If Not innColumnShown AndAlso visible Then
-                        AMABaseController.Instance.DoSendStatisticToDatamart(CType(352, DMStatisticSections), Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(352, DMStatisticSections), Nothing)
                     End If
                 Case "_ogrn"
                     If Not ogrnColumnShown AndAlso visible Then
-                        AMABaseController.Instance.DoSendStatisticToDatamart(CType(352, DMStatisticSections), Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(352, DMStatisticSections), Nothing)
                     End If
                 Case "_bank_details"
                     If Not bankDetailsColumnShown AndAlso visible Then
-                        AMABaseController.Instance.DoSendStatisticToDatamart(CType(352, DMStatisticSections), Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(352, DMStatisticSections), Nothing)
                     End If
             End Select
         End Sub
