@@ -172,12 +172,15 @@ namespace Xceed.SmartUI.Controls.ExplorerTaskPane
                         task.Bounds = new Rectangle(area.X + 12, y, area.Width - 12, taskSize.Height);
                         y += taskSize.Height + 1;
                     }
-                y += 6;
+                y += GroupSpacing;
             }
         }
 
         /// <summary>Space at the left and right of the groups.</summary>
         public int MarginWidth { get; set; } = 4;
+
+        /// <summary>Space between one group's last task and the next group.</summary>
+        public int GroupSpacing { get; set; } = 6;
 
         protected override void OnPaint(PaintEventArgs e)
         {

@@ -74,7 +74,7 @@ Public Class ProcedureDocumentBuilder
     ''' prepared. Throws ApplicationException when the procedure or a matching action is not found.
     ''' </summary>
     Private Function PrepareGenerator(manProcId As Guid) As DocumentGenerator
-        Dim p As OBVEVO.Data.ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(manProcId)
+        Dim p As OBVEVO.Data.ManagerProcedureDS = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(manProcId)
         Dim debtorId As Guid = Guid.Empty
         Dim procId As Guid = Guid.Empty
         Dim managerId As Guid = Guid.Empty
@@ -126,7 +126,7 @@ Public Class ProcedureDocumentBuilder
         'Поиск названия должника и ФИО Судьи
         Dim debtorName As String = ""
         Dim judgeName As String = ""
-        Dim p As OBVEVO.Data.ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(manProcId)
+        Dim p As OBVEVO.Data.ManagerProcedureDS = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(manProcId)
         Dim debtor As OBVEVO.Data.DeptorDS = Nothing
         Dim manPr = p.ManagerProcedure.Any
         ' When the procedure is not found, the debtor and judge names stay empty.

@@ -548,7 +548,7 @@ Partial Public Class WorkersPacketRequestForm
                         envD.ToName = nameTo
                         ' Names with quotes or guillemets are left as entered, so quoted
                         ' organization names are not declined.
-                        If Settings.Instance.AUseMorpher AndAlso nameTo.IndexOf(""""c) = -1 AndAlso nameTo.IndexOf("«") = -1 AndAlso nameTo.IndexOf("»") = -1 Then
+                        If OBVEVO.Common.Settings.Instance.AUseMorpher AndAlso nameTo.IndexOf(""""c) = -1 AndAlso nameTo.IndexOf("«") = -1 AndAlso nameTo.IndexOf("»") = -1 Then
                             Dim ps As IСклоняемое = (New Склонятель()).Проанализировать(nameTo)
                             If Not ps Is Nothing Then
                                 Dim isFIO = ps.ЯвляетсяФИО
@@ -599,7 +599,7 @@ Partial Public Class WorkersPacketRequestForm
         Dim startDate As Date = JsonConvert.DeserializeObject(Of Date)(dateStr)
 
         'Вычисляем календарь
-        Dim wcm = New WorkCalendarManager(Settings.Instance.AConnectedFMRoot)
+        Dim wcm = New WorkCalendarManager(OBVEVO.Common.Settings.Instance.AConnectedFMRoot)
         Dim nYearIndex = wcm.GetCalendarIndexByYear(startDate.Year)
         ' An empty string means "no calendar for that year". A found date is returned as a
         ' JSON-quoted string.
@@ -985,7 +985,7 @@ Partial Public Class WorkersPacketRequestForm
         DBCommon.SetDbValue(moutrowt, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
         DBCommon.SetDbValue(moutrowt, "document_name", documentName, DBCommon.DBTypeEnum.String)
 
-        Dim typeEnvelope As String = Settings.Instance.AMailRegistryTypeEnvelope
+        Dim typeEnvelope As String = OBVEVO.Common.Settings.Instance.AMailRegistryTypeEnvelope
         ' The envelope type is set only when configured. Otherwise the row keeps its default.
         If Not String.IsNullOrEmpty(typeEnvelope) Then
             DBCommon.SetDbValue(moutrowt, "type_envelope", typeEnvelope, DBCommon.DBTypeEnum.String)

@@ -682,7 +682,7 @@ Public Class WorkerListForm
     ''' <returns>Возвращает <c>True</c>, если данные корректны, иначе <c>False</c>.</returns>
     Private Function ValidateDate() As Boolean
         ' проверка данных на форме, текст ошибки будет отображён в tooltip
-        Dim context = New ValidationContext(tipValidation)
+        Dim context = New OBVEVO.Common.Validation.ValidationContext(tipValidation)
         context.ValidateDate(txtDismissalDate, True)
         Return context.Validated
     End Function

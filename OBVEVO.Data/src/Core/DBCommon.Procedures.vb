@@ -209,9 +209,9 @@ Partial Module DBCommon
 
 #End Region
 
-    ''' <summary>The first day of the date's month.</summary>
-    Public Function GetMonthPeriodStart(ByVal value As Date) As Date
-        Return New Date(value.Year, value.Month, 1)
+    ''' <summary>The first month (1, 4, 7 or 10) of the quarter the date falls in; callers build the quarter's first day from it.</summary>
+    Public Function GetMonthPeriodStart(ByVal value As Date) As Integer
+        Return ((value.Month - 1) \ 3) * 3 + 1
     End Function
 
     ''' <summary>Escapes the characters a DataView row filter treats as wildcards or quotes.</summary>
