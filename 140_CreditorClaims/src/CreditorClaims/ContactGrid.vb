@@ -149,7 +149,7 @@ Public Class ContactGrid
             If Not (row.fulladdress = String.Empty) Then
                 ' The setting puts the postal code either last ("City, Street, Index") or first
                 ' ("Index, City, Street").
-                If (Settings.Instance.ANewPostAddressForm) Then
+                If (OBVEVO.Common.Settings.Instance.ANewPostAddressForm) Then
                     row.fulladdress = row.fulladdress + ", " + row.post_index
                 Else
                     row.fulladdress = row.post_index + ", " + row.fulladdress

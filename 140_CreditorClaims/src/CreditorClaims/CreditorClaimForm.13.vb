@@ -56,6 +56,10 @@ Partial Public Class CreditorClaimForm
         Queue10_2
         Queue10_3
         Queue10_4
+        Queue16_1
+        Queue16_2
+        Queue20_1
+        Queue20_2
     End Enum
 
     Public Class SettingFlagsBuilder

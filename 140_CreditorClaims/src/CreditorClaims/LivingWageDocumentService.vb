@@ -115,11 +115,11 @@ Public Class LivingWageDocumentService
 	End Sub
 
 	Public Function GetPreambleParams(manProcId As Guid, signedManagerId As Guid, debtorId As Guid) As PreambleParams Implements IMassiveRepaymentBridge.GetPreambleParams
-		Dim dao As IPacketRequestDAO(Of DebtorInfo, ManagerInfo, ManagerProcedureInfo) = PacketRequestFactory.DataFactory.GetPacketRequestDAO(DB.g_Connection)
-		Dim managerProcedure As ManagerProcedureInfo = dao.GetManagerProcedureById(manProcId)
+		Dim dao As IPacketRequestDAO(Of OBVEVO.Domain.PacketRequest.DebtorInfo, OBVEVO.Domain.PacketRequest.ManagerInfo, OBVEVO.Domain.PacketRequest.ManagerProcedureInfo) = PacketRequestFactory.DataFactory.GetPacketRequestDAO(DB.g_Connection)
+		Dim managerProcedure As OBVEVO.Domain.PacketRequest.ManagerProcedureInfo = dao.GetManagerProcedureById(manProcId)
 		' An empty signedManagerId means the document is signed by the manager of the procedure.
-		Dim manager As ManagerInfo = If(signedManagerId = Guid.Empty, dao.GetManagerByManProcId(manProcId), dao.GetManagerById(signedManagerId))
-		Dim debtor As DebtorInfo = dao.GetDebtorById(debtorId)
+		Dim manager As OBVEVO.Domain.PacketRequest.ManagerInfo = If(signedManagerId = Guid.Empty, dao.GetManagerByManProcId(manProcId), dao.GetManagerById(signedManagerId))
+		Dim debtor As OBVEVO.Domain.PacketRequest.DebtorInfo = dao.GetDebtorById(debtorId)
 		' The next mail number is fetched now and used later by CreateMailOut when the mail record
 		' has no number of its own.
 		preambleParams = New PreambleParams With {.Debtor = debtor, .Manager = manager, .ManagerProcedure = managerProcedure, .NowDate = Date.Now.ToShortDateString(), .IsEmptyHeader = Addresses.HeaderDataHelper.IsSpecialDocument(manager.ManagerId), .MailOutNumber = MailOutBO.GetNextMailNumber(manProcId, Nothing)}
@@ -145,7 +145,7 @@ Public Class LivingWageDocumentService
         Interop.Datamart.DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, Interop.Datamart.DMStatisticSections.CreateRepaymentInMassiveRepayments)
         Dim accountDs As AccountDS = New AccountDS
         Dim transaction As AccountDS.AccountTransactionRow = AccountTransactionBO.NewAccountTransactionRow(accountDs)
-        transaction.transaction_type = TransactionType.Outcome
+        transaction.transaction_type = AccountingTypeEnum.Outcome
         Select Case info.ReceivingPaymentsInfo.TransferKind
             Case TransferKindEnum.ThirdPerson
                 transaction.payer = CType(info.ReceivingPaymentsInfo, PaymentReceiver).Name
