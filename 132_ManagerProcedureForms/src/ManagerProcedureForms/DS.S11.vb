@@ -150,9 +150,9 @@ Namespace ManagerProcedureForms
                 ' Only the two listed statuses set _review_sent. Any other status leaves the
                 ' column unset.
                 Select Case statement.ReviewSent
-                    Case OBVEVO.Domain.Registry.ReviewSentStatuses.Отзыв
+                    Case OBVEVO.Domain.Registry.ReviewSentStatuses.FeedbackSent
                         drwRegistryAdditional._review_sent = "отзыв"
-                    Case OBVEVO.Domain.Registry.ReviewSentStatuses.Возражение
+                    Case OBVEVO.Domain.Registry.ReviewSentStatuses.AnObjectionHasBeenSent
                         drwRegistryAdditional._review_sent = "возражение"
                 End Select
                 Const aboutReceivingColumnName As String = "about_receiving"

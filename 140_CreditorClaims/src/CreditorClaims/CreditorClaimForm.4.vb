@@ -869,7 +869,7 @@ Partial Public Class CreditorClaimForm
         Dim regex = "№\d+;(\s*\d{2}\.\d{2}\.\d{4},|)\s*\w*\s*\w\.\w\.$"
         'Если очищено поле то после ввода номера строки вводится готовая строка
         If _changeMark.ОтметкаОбИзмененииТребования.Trim().Length = 0 OrElse
-           Regex.IsMatch(_changeMark.ОтметкаОбИзмененииТребования, regex) Then
+           System.Text.RegularExpressions.Regex.IsMatch(_changeMark.ОтметкаОбИзмененииТребования, regex) Then
             Dim out As Int64
             If Int64.TryParse(txtNumberLineNext.Text, out) Then
                 Dim str As String = String.Empty

@@ -519,9 +519,9 @@ Partial Public Class CreditorClaimForm
 	''' </summary>
 	Private Overloads Shared Function IsSpecialProcedure(ByVal manProcId As Guid) As Boolean
 		Dim proc_type As ManagerProcedureType = GetProcedureType(manProcId, Nothing)
-		Return proc_type = ManagerProcedureType.DebtRestructuring OrElse proc_type =
-			   ManagerProcedureType.PropertyRealization OrElse proc_type =
-			   ManagerProcedureType.DeceasedDebtor
+		Return proc_type = DBCommon.ManagerProcedureType.DebtRestructuring OrElse proc_type =
+			   DBCommon.ManagerProcedureType.PropertyRealization OrElse proc_type =
+			   DBCommon.ManagerProcedureType.DeceasedDebtor
 	End Function
 #End Region
 

@@ -180,7 +180,7 @@ Partial Public Class ManagerProcedureForm
             AddCashAccount(manProcRow, accs)
             AddOwnFundsAccount(manProcRow, accs)
         Else
-            For Each a In accs.Account
+            For Each a As AccountDS.AccountRow In accs.Account
                 AccountBO.CopyAccountWithStartBalance(a, _manProcId)
             Next
 

@@ -94,14 +94,14 @@ Namespace App.Analytics.History
                 .ItemId = tag.Claim.ClaimId,
                 .ProcedureName = $"{tag.ManagerProcedure.DebtorName}, {tag.ManagerProcedure.ProcedureShortName}",
                 .MessageType =
-                    If(isFirst, Interop.Elrolor.Model.MessageType.ClaimAdded, Interop.Elrolor.Model.MessageType.ClaimIn),
-                .ArbitralDecreeType = Interop.Elrolor.Model.ArbitralDecreeType.Undefined,
+                    If(isFirst, Global.Interop.Elrolor.Model.MessageType.ClaimAdded, Global.Interop.Elrolor.Model.MessageType.ClaimIn),
+                .ArbitralDecreeType = Global.Interop.Elrolor.Model.ArbitralDecreeType.Undefined,
                 .MessageNumber = efrsbInfo.MessageNumber,
                 .MessageDate = efrsbInfo.MessageDate,
                 .MessageGuidText = efrsbInfo.MessageGuidText?.ToString().Replace("-", "")
             }
             With newDataAboutMessageEfrsbForm
-                .EventName = DataAboutMessageEfrsbController.GetEventName(.MessageType, Interop.Elrolor.Model.ArbitralDecreeType.Undefined)
+                .EventName = DataAboutMessageEfrsbController.GetEventName(.MessageType, Global.Interop.Elrolor.Model.ArbitralDecreeType.Undefined)
                 ' Must run before the tooltip, which reads NeedOccurrenceDate and EstimatedDate.
                 SetManagerProcedureEventDates(newDataAboutMessageEfrsbForm, tag, isFirst)
                 .EventToolTipText = DataAboutMessageEfrsbController.GetCreditorClaimEventToolTipText(.NeedOccurrenceDate,
@@ -322,9 +322,9 @@ Namespace App.Analytics.History
         End Function
 
         Public Function OpenClaimProps(tabItem As TabItemInfo, Optional parentWindow As IWin32Window = Nothing) As Boolean Implements IBridgeCreditorClaimTab.OpenClaimProps
-            Dim editVisibility = New ManagerProcedureForms.J11.ClaimPropsOptions
-            editVisibility.HideItem(ManagerProcedureForms.J11.ClaimPropsOption.HidePenaltiesButton). _
-                HideItem(ManagerProcedureForms.J11.ClaimPropsOption.HideMultiplyAddButton)
+            Dim editVisibility = New CreditorClaimForm.SettingFlagsBuilder
+            editVisibility.AddFlag(CreditorClaimForm.FormSetting.HidePenaltiesButton). _
+                AddFlag(CreditorClaimForm.FormSetting.HideMultiplyAddButton)
             Return ManagerProcedureForms.ClaimWorkflow.EditClaimFromTab(tabItem, editVisibility, parentWindow)
         End Function
 
