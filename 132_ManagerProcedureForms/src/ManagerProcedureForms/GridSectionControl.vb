@@ -598,7 +598,7 @@ Namespace ManagerProcedureForms
                     Log.Error("Из файла xml удален пользовательский фильтр с именем '" & _filterSettings.Name & "'")
                     UserSettings.Instance.DeleteFilterSettings(_filterSettings.Key)
                 Else
-                    ContentViewState.CurrentFilter = New FilterPair
+                    ContentViewState.CurrentFilter = New CreditorClaims.FilterPair
                     ContentViewState.CurrentFilter.First = New NamedCustomDBFilter(_customDBFilter)
 
                     If Not _secondCustomDBFilter Is Nothing Then

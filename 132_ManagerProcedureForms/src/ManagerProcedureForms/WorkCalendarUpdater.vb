@@ -12,11 +12,11 @@ Public Class WorkCalendarUpdater
 
     Public Sub New()
         _log = log4net.LogManager.GetLogger(Me.GetType())
-        intPeriod = 86400
+        _repeatSeconds = 86400
     End Sub
 
     Protected Overrides Sub DoWork()
-        RunWorker()
+        StartWorker()
     End Sub
 
     Private Sub UpdateCalendars()

@@ -161,7 +161,7 @@ Partial Friend Class SumView
    Private Shared Sub SendStatistic()
        ' CType throws InvalidCastException if the controller instance does not implement
        ' MainController.
-       CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.DMSS_VIEWSUM_COPY, Nothing)
+       CType(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.CreditorClaimSumCopyToClipboard, Nothing)
    End Sub
 
 #End Region

@@ -85,8 +85,8 @@ Namespace App.Analytics.History
         End Sub
 
         Private Shared Function GetOkEfrsbModel(tag As TabItemInfo, isFirst As Boolean) As DataAboutMessageEfrsbModel
-            ' isFirst selects the inclusion notice (CreditorsDemandRegistered, ClaimAdded).
-            ' Otherwise the receiving notice is used (ReceivingCreditorDemand, ClaimIn).
+            ' isFirst selects the inclusion notice (CreditorsDemandRegistered).
+            ' Otherwise the receiving notice is used (ReceivingCreditorDemand).
             Dim efrsbInfo = If(isFirst, tag.CreditorsDemandRegistered, tag.ReceivingCreditorDemand)
             Dim newDataAboutMessageEfrsbForm = New DataAboutMessageEfrsbModel With {
                 .DebtorId = tag.ManagerProcedure.DebtorId,
@@ -94,14 +94,14 @@ Namespace App.Analytics.History
                 .ItemId = tag.Claim.ClaimId,
                 .ProcedureName = $"{tag.ManagerProcedure.DebtorName}, {tag.ManagerProcedure.ProcedureShortName}",
                 .MessageType =
-                    If(isFirst, Global.Interop.Elrolor.Model.MessageType.ClaimAdded, Global.Interop.Elrolor.Model.MessageType.ClaimIn),
-                .ArbitralDecreeType = Global.Interop.Elrolor.Model.ArbitralDecreeType.Undefined,
+                    If(isFirst, Global.Interop.Elrolor.Model.MessageType.CreditorsDemandRegistered, Global.Interop.Elrolor.Model.MessageType.ReceivingCreditorDemand2),
+                .ArbitralDecreeType = Global.Interop.Elrolor.Model.ArbitralDecreeType.None,
                 .MessageNumber = efrsbInfo.MessageNumber,
                 .MessageDate = efrsbInfo.MessageDate,
                 .MessageGuidText = efrsbInfo.MessageGuidText?.ToString().Replace("-", "")
             }
             With newDataAboutMessageEfrsbForm
-                .EventName = DataAboutMessageEfrsbController.GetEventName(.MessageType, Global.Interop.Elrolor.Model.ArbitralDecreeType.Undefined)
+                .EventName = DataAboutMessageEfrsbController.GetEventName(.MessageType, Global.Interop.Elrolor.Model.ArbitralDecreeType.None)
                 ' Must run before the tooltip, which reads NeedOccurrenceDate and EstimatedDate.
                 SetManagerProcedureEventDates(newDataAboutMessageEfrsbForm, tag, isFirst)
                 .EventToolTipText = DataAboutMessageEfrsbController.GetCreditorClaimEventToolTipText(.NeedOccurrenceDate,
