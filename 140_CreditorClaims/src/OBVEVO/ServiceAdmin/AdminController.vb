@@ -534,10 +534,10 @@ Namespace OBVEVO.ServiceAdmin
 
                     CustomDialog.ShowDialog()
                     Select Case CustomDialog.CustomDialogResult
-                        Case FormCustomDialog.CustomDialogResults.Button0
+                        Case FormCustomDialog.CustomDialogResults.FirstButton
                             Diagnostics.Process.Start(Settings.Instance.AFMRoot)
                             SetFM(FolderDlgLoc.SelectedPath)
-                        Case FormCustomDialog.CustomDialogResults.Button1
+                        Case FormCustomDialog.CustomDialogResults.SecondButton
                             SetFM(FolderDlgLoc.SelectedPath)
                         ' Closing the dialog any other way keeps the old folder and skips logging
                         ' and refresh.
