@@ -117,14 +117,14 @@ Partial Public Class ManagerProcedureForm
 
 #Region "Private Methods"
     Private Sub OnFormLoad(sender As Object, e As EventArgs) Handles MyBase.Load
-        AddHandler _measureList.NewMeasureEvent, AddressOf MeasureList1_NewMeasure
-        AddHandler _measureList.EditMeasureEvent, AddressOf MeasureList1_EditMeasure
-        AddHandler _measureList.DeleteMeasureEvent, AddressOf MeasureList1_DeleteMeasure
+        AddHandler _measureList.NewMeasureEvent, AddressOf AddMeasure
+        AddHandler _measureList.EditMeasureEvent, AddressOf EditMeasure
+        AddHandler _measureList.DeleteMeasureEvent, AddressOf DeleteMeasure
         ' Cloning a measure is routed to the edit handler.
-        AddHandler _measureList.CloneMeasureEvent, AddressOf MeasureList1_EditMeasure
-        AddHandler _measureList.OpenMailOutPropsEvent, AddressOf MeasureList1_OpenMailOutProps
-        AddHandler _measureList.OpenNewMailInFormEvent, AddressOf ucMeasureList1_OpenNewMailInForm
-        AddHandler _measureList.OpenMailInPropsEvent, AddressOf ucMeasureList1_OpenMailInProps
+        AddHandler _measureList.CloneMeasureEvent, AddressOf EditMeasure
+        AddHandler _measureList.OpenMailOutPropsEvent, AddressOf OpenMeasureDialog
+        AddHandler _measureList.OpenNewMailInFormEvent, AddressOf AddDefaultMeasure
+        AddHandler _measureList.OpenMailInPropsEvent, AddressOf EditMeasureById
 
         If _formMode <> 1 Then
             Dim procedureRow = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
@@ -463,7 +463,7 @@ Partial Public Class ManagerProcedureForm
         End If
 
         Text = String.Format("Новая процедура по {0}", "предприятию")
-        listRepr.FillListRepresentative(_manProcId)
+        listRepr.LoadByProcId(_manProcId)
         btnMove.Visible = False
         btnClose.Visible = False
         btnPackageRequests.Visible = False
@@ -495,9 +495,9 @@ Partial Public Class ManagerProcedureForm
         txtDescription.Text = DBCommon.StringDBValue(_procedureRow, "description", DBCommon.DBTypeEnum.String)
         txtNote.Text = DBCommon.StringDBValue(_procedureRow, "notes", DBCommon.DBTypeEnum.String)
 
-        listRepr.FillListRepresentative(_manProcId)
+        listRepr.LoadByProcId(_manProcId)
         LoadAppeals(_procedureRow.appeals)
-        FillMeasures(_procedureRow.measure)
+        LoadMeasures(_procedureRow.measure)
 
         If Not (_isGeneralLoaded OrElse IsExtendedStatistics OrElse _isTeamLoaded OrElse _isMeasureLoaded) Then
             tabProps.TabPages.Remove(tabSubsidiary)

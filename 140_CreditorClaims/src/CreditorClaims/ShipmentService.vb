@@ -103,7 +103,7 @@ Public Class ShipmentService
             Case "stamp"
                 request.payment_method = RussianPostPaymentMethods.STAMP.ToString()
             Case "online_payment_mark"
-                request.payment_method = RussianPostPaymentMethods.ELECTRONIC.ToString()
+                request.payment_method = RussianPostPaymentMethods.ONLINE_PAYMENT_MARK.ToString()
             Case "cashless"
                 request.payment_method = RussianPostPaymentMethods.CASHLESS.ToString()
         End Select

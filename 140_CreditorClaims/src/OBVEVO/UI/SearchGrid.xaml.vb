@@ -175,7 +175,7 @@ Public Class SearchGridState : Inherits NotifyPropertyChanged
                 ' A visible row drops out of the count when any of its AddNewRow cells reports
                 ' True; Exit For ensures it is subtracted only once.
                 For Each cell In row.Cells.OfType(Of Xceed.Grid.Cell)().Where(Function(c) TypeOf c.CellViewer Is CreditorClaims.AddNewRow)
-                    If CType(cell.CellViewer, CreditorClaims.AddNewRow)(cell) Then
+                    If CType(cell.CellViewer, CreditorClaims.AddNewRow).IsAddNew(cell) Then
                         i -= 1
                         Exit For
                     End If
