@@ -661,9 +661,9 @@ Public Class RegistryImporter
             'comment - Комментарий для кредитора
             Dim sbComment As New Text.StringBuilder
             Dim tPremisesInfo = GetInfoOfPremise(item)
-            ' Premise types whose value is below Office count as residential, so this depends on
-            ' the declaration order of Premise.PremiseType.
-            Dim bIsLivingCare = tPremisesInfo.PremiseType < Premise.PremiseType.Office
+            ' Premise types whose value is below NonResidential count as residential, so this depends on
+            ' the declaration order of Premise.PremiseTypeEnum.
+            Dim bIsLivingCare = tPremisesInfo.PremiseType < Premise.PremiseTypeEnum.NonResidential
 
             If (item.ClaimSumPaid > 0) Then sbComment.AppendFormat(
                 "Сумма, уплаченная кредитором застройщику по договору, предусматривающему передачу {0} помещения и (или) стоимость переданного застройщику имущества в рублях: {1} руб.",

@@ -103,7 +103,7 @@ Namespace ManagerProcedureForms
 						If lookupForm.ShowDialog() = DialogResult.OK Then
 							' Only an exact single selection is accepted. Zero or several rows
 							' after OK leave DataJson unset.
-							If lookupForm.MyState.SelectRows().Count = 1 Then
+							If lookupForm.MyState.SelectRows(True).Count = 1 Then
 								Dim rows As IEnumerable(Of ManagerDS.ManagerRow) = lookupForm.MyState.SelectRows(True).Cast(Of ManagerDS.ManagerRow)()
 								' This changes the form's manager, so later requests such as
 								' OpenManagerProps and the insurance cases use the newly chosen

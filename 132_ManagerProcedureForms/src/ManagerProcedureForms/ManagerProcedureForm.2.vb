@@ -97,7 +97,7 @@ Partial Public Class ManagerProcedureForm
 #End Region
 
 #Region "Folder Spouse"
-    Private _mode As SettingFlagsState = New SettingFlagsState
+    Friend _mode As SettingFlagsState = New SettingFlagsState
     Private _currentTitle As String = String.Empty
 #End Region
 

@@ -152,7 +152,7 @@ Namespace CreditorClaims
                     Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.MassRepaymentChangeDate, Nothing)
 
                 End If
-                If MassRepaymentInfo.CreatingOutcomeType = OBVEVO.Domain.MassPayment.MassPaymentCreatingOutcomeType.WithCommitOutcomeEvents Then
+                If MassRepaymentInfo.CreatingOutcomeType = OBVEVO.Domain.MassPayment.MassPaymentCreatingOutcomeType.Confirmed Then
                     Me.GetController.DoSendStatisticToDatamart(DMStatisticSections.SaveMassRepaymentWithConfirmedOutcomes, Nothing)
                 End If
 

@@ -67,7 +67,7 @@ Public Class RecipientsForm
             ' The worker only lets the script call return at once. Invoke runs the dialogs on the
             ' UI thread, and the worker thread waits until they close. An exception inside this
             ' block comes back through Invoke and lands in the Catch below.
-            Invoke(New NewsDialog.VoidCallback(
+            Invoke(New ManagerSearchBridge.VoidCallback(
                 Sub()
                     Select Case args.FormName
                         Case "OpenContactForm"

@@ -645,9 +645,9 @@ Public Class RegistryImporter
 
             Dim comment As New Text.StringBuilder
             Dim premiseInfo As PremiseInfo = CreatePremiseInfo(info)
-            ' Residential means an enum value below PremiseType.Building, so this depends on the
+            ' Residential means an enum value below PremiseTypeEnum.NonResidential, so this depends on the
             ' enum's order.
-            Dim isResidential As Boolean = premiseInfo.PremiseType < PremiseType.Building
+            Dim isResidential As Boolean = premiseInfo.PremiseType < PremiseTypeEnum.NonResidential
 
             If info.ClaimSumPaid > 0 Then
                 comment.AppendFormat("Сумма, уплаченная кредитором застройщику по договору, предусматривающему передачу {0} помещения и (или) стоимость переданного застройщику имущества в рублях: {1} руб.", If(isResidential, "жилого", "нежилого"), OBVEVO.Common.Util.FormatCurrency(info.ClaimSumPaid))
