@@ -66,5 +66,15 @@ namespace OBVEVO.SharpUtils.Actions
             }
             return holidays.ToArray();
         }
+
+        /// <summary>
+        /// Признаки рабочего дня месяца: элемент day - 1 относится к числу day.
+        /// </summary>
+        public bool[] GetDaysForMonth(int month)
+        {
+            var days = new bool[DateTime.DaysInMonth(Year, month)];
+            Array.Copy(AllDays, new DateTime(Year, month, 1).DayOfYear - 1, days, 0, days.Length);
+            return days;
+        }
     }
 }

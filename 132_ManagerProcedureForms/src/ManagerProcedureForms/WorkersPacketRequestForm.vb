@@ -909,7 +909,7 @@ Partial Public Class WorkersPacketRequestForm
 
         Dim filePath As String
         If (requestType = TypeWorkerPacketRequest.Notification) Then
-            filePath = Approvals.AMALetterHelpers.GetFileStoragePath(Me.managerProcId, DBCommon.MailTypeEnum.MailOut)
+            filePath = Global.App.Interop.CorrespondenceFolders.GetMailTypeFolder(Me.managerProcId, DBCommon.MailTypeEnum.MailOut)
         Else
             filePath = FileStorageBO.GetWorkerOrdersPath(Me.managerProcId)
             ' Orders get a ten-digit ddMMyyHHmm stamp, so repeated orders for one name differ by
@@ -939,7 +939,7 @@ Partial Public Class WorkersPacketRequestForm
         ' Notices get their own subfolder named after the file in outgoing mail storage. Orders
         ' all share one worker orders folder.
         If requestType = TypeWorkerPacketRequest.Notification Then
-            filePath = Approvals.AMALetterHelpers.GetFileStoragePath(managerProcId, DBCommon.MailTypeEnum.MailOut)
+            filePath = Global.App.Interop.CorrespondenceFolders.GetMailTypeFolder(managerProcId, DBCommon.MailTypeEnum.MailOut)
             filePath = Path.Combine(filePath, fileName)
         Else
             filePath = FileStorageBO.GetWorkerOrdersPath(managerProcId)

@@ -237,7 +237,7 @@ Partial Public Class ManagerProcedureForm
                                                  String.Empty)
         Dim oresult As String = String.Empty
         Try
-            Invoke(New ManagerSearchBridge.VoidCallback(Sub() oresult = OpenModalProcedureForm(bwFormArgs.FormName, bwFormArgs.FormOperation)))
+            Invoke(New CreditorClaims.ManagerSearchBridge.VoidCallback(Sub() oresult = OpenModalProcedureForm(bwFormArgs.FormName, bwFormArgs.FormOperation)))
         Catch ex As Exception
             bwFormResult.Data = "error"
             e.Result = bwFormResult

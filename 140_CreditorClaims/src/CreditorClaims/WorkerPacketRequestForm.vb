@@ -127,7 +127,7 @@ Public Class WorkerPacketRequestForm
             Progress.Start(Me, "Редактирование шаблона", "Формируем название файла", True, False)
             ' The DoWork handlers read this argument late-bound as content and workers. The first
             ' value is the page HTML, the second the workers JSON.
-            bw.RunWorkerAsync(New Global.Collections.WorkerAssignment(Of String, String)(contentArgs, args))
+            bw.RunWorkerAsync(New With {Key .content = contentArgs, Key .workers = args})
         End If
         ' Blocks the page's call until the worker is no longer busy, while still pumping window
         ' messages so progress updates and the completion handler can run on the UI thread
@@ -335,7 +335,7 @@ Public Class WorkerPacketRequestForm
 
         If Not Me._printWorker.IsBusy = True Then
             Progress.Start(Me, "Печать запросов", "Формируем название файла", True, False)
-            Me._printWorker.RunWorkerAsync(New Global.Collections.WorkerAssignment(Of String, String)(contentArgs, args))
+            Me._printWorker.RunWorkerAsync(New With {Key .content = contentArgs, Key .workers = args})
         End If
 
         Do While Me._printWorker.IsBusy = True
@@ -951,7 +951,7 @@ Public Class WorkerPacketRequestForm
         DBCommon.SetDbValue(row, "sender", sender, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(row, "sender_address", sender_address, DBCommon.DBTypeEnum.String)
 
-        DBCommon.SetDbValue(row, "type_request", CStr(MailOutTypeRequestEnum.None), DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "type_request", CStr(OBVEVO.Domain.PacketRequest.RequestTypeEnum.Other), DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(row, "include_report", "False", DBCommon.DBTypeEnum.Boolean)
         DBCommon.SetDbValue(row, "document_name", documentName, DBCommon.DBTypeEnum.String)
         ' type_envelope is written only when the setting is non-empty; otherwise the value
