@@ -254,7 +254,7 @@ Partial Public Class ManagerProcedureForm
             ' or opened.
             If Not _isAllTabsReady Then Return
             'сохраняем промежуточные изменения
-            Dim jsonTab = CType(InvokeScript(wbMainInfo, "return window.getContentFromTab();"), String)
+            Dim jsonTab = CType(OBVEVO.WebForms.Browsers.BrowserExtension.InvokeScript(wbMainInfo, "return window.getContentFromTab();"), String)
             _generalTab2 = JsonConvert.DeserializeObject(Of ManProcGeneralTab)(jsonTab)
 
             Dim caseNumber As String = _generalTab2.CourtCaseNumber
@@ -271,7 +271,7 @@ Partial Public Class ManagerProcedureForm
                         ' The whole dataset is written so the new date is stored before the page
                         ' is updated with it.
                         ManagerProcedureBO.Update(_procedureDataSet, Nothing)
-                        InvokeVoidScript(wbMainInfo, "window.setContentForTab", JsonConvert.SerializeObject(_generalTab2))
+                        OBVEVO.WebForms.Browsers.BrowserExtension.InvokeVoidScript(wbMainInfo, "window.setContentForTab", JsonConvert.SerializeObject(_generalTab2))
                     Catch ex As Exception
                         _log.ErrorFormat("Ошибка при установке даты приёма заявления о банкротстве")
                     End Try

@@ -434,7 +434,7 @@ Public Class DistributionForm
 
         Dim debtorAccount = CType(cmbDebtorAccount.SelectedItem, AccountChoice)
 
-        Dim processManager As ManagerDS = ManagerBO.GetManagerName(ManagerProcedureBO.GetByManProcId(Me.id1).ManagerProcedure(0).manager_id, False, Nothing, False, Nothing)
+        Dim processManager As String = ManagerBO.GetManagerName(ManagerProcedureBO.GetByManProcId(Me.id1).ManagerProcedure(0).manager_id, False, Nothing, False, Nothing)
 
         
         For Each claim In claimsForAssign
