@@ -341,7 +341,7 @@ Namespace CreditorClaims
                 RegistryActions.PrintRegistryAction,
                 RegistryActions.CloneClaimAction,
                 RegistryActions.DeleteClaimAction,
-                RegistryActions.ClaimOtherMenu(MyBase.TypeDeptor)}
+                RegistryActions.GetOtherMenu(MyBase.TypeDeptor)}
             Return list.ToArray()
         End Function
 
@@ -403,17 +403,17 @@ Namespace CreditorClaims
             End If
 
             If vkRowMoveClaimOtherQueue0 OrElse vkRowMoveClaimOtherQueueWithReason Then
-                box.Add(RegistryActions.MoveWithReasonMenu(MyBase.TypeDeptor))
+                box.Add(RegistryActions.GetMoveWithReasonMenu(MyBase.TypeDeptor))
             End If
 
             ' The move-without-reason submenu appears only when the single current row qualifies
             ' for at least one plain move.
             If vkRowMoveClaimOtherQueue3 OrElse vkRowMoveClaimOtherQueue2 OrElse vkRowMoveClaimOtherQueue1 OrElse
                vkRowMoveClaimOtherQueue4 Then
-                box.Add(RegistryActions.MoveWithoutReasonMenu(MyBase.TypeDeptor))
+                box.Add(RegistryActions.GetMoveWithoutReasonMenu(MyBase.TypeDeptor))
             End If
 
-            box.Add(RegistryActions.ClaimOtherMenu(MyBase.TypeDeptor))
+            box.Add(RegistryActions.GetOtherMenu(MyBase.TypeDeptor))
             Return box.ToArray()
         End Function
 
