@@ -76,7 +76,7 @@ Public Class BudgetItemState
         Get
             ' A null custom flag counts as not custom.
             If Not CurrentRow Is Nothing AndAlso Not CurrentBudgetItem.Is_customNull Then
-                Return CurrentBudgetItem._custom
+                Return CBool(CurrentBudgetItem._custom)
             Else
                 Return False
             End If

@@ -205,8 +205,8 @@ Partial Public Class ManagerProcedureForm
         Dim subsidiaryFileStore = New SubsidiaryBridge()
 
         _subsidiaryTab2.Init(DB.g_Connection, _manProcId, subsidiaryFileStore)
-        AddHandler _subsidiaryTab2.ContentUpdated, New Action(AddressOf LoadSubsidiary)
-        AddHandler _subsidiaryTab2.SubsidiaryFormOpenning, New Action(AddressOf FormatDeclarationDate)
+        AddHandler _subsidiaryTab2.ContentUpdated, New System.Action(AddressOf LoadSubsidiary)
+        AddHandler _subsidiaryTab2.SubsidiaryFormOpenning, New System.Action(AddressOf FormatDeclarationDate)
 
         ' The fallback title is used both outside ProPlus and when no project group was found.
         If Common.g_IsProPlus And Not IsNothing(_projectGroup) Then

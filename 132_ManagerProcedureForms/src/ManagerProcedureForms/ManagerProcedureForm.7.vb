@@ -602,7 +602,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
         ''' </summary>
         Private Sub OnAppealSelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstAppeals.DoubleClick
             If Not lstAppeals.SelectedIndex = -1 Then
-                AddAppeal(lstAppeals.SelectedIndex)
+                EditAppeal(lstAppeals.SelectedIndex)
             End If
         End Sub
 
@@ -618,9 +618,9 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
                     Case "AddAppeal"
                         AddAppeal()
                     Case "EditAppeal"
-                        AddAppeal(Me.lstAppeals.SelectedIndex)
+                        EditAppeal(Me.lstAppeals.SelectedIndex)
                     Case "DeleteAppeal"
-                        DeleteAppeal(Me.lstAppeals.SelectedIndex)
+                        DeleteAppealAt(Me.lstAppeals.SelectedIndex)
                     Case Else
                         Throw New NotSupportedException("Unknown command")
                 End Select
