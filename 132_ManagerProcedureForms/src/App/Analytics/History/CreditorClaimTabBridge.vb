@@ -85,8 +85,8 @@ Namespace App.Analytics.History
         End Sub
 
         Private Shared Function GetOkEfrsbModel(tag As TabItemInfo, isFirst As Boolean) As DataAboutMessageEfrsbModel
-            ' isFirst selects the inclusion notice (CreditorsDemandRegistered, ClaimAdded).
-            ' Otherwise the receiving notice is used (ReceivingCreditorDemand, ClaimIn).
+            ' isFirst selects the inclusion notice (CreditorsDemandRegistered).
+            ' Otherwise the receiving notice is used (ReceivingCreditorDemand).
             Dim efrsbInfo = If(isFirst, tag.CreditorsDemandRegistered, tag.ReceivingCreditorDemand)
             Dim newDataAboutMessageEfrsbForm = New DataAboutMessageEfrsbModel With {
                 .DebtorId = tag.ManagerProcedure.DebtorId,
@@ -94,14 +94,14 @@ Namespace App.Analytics.History
                 .ItemId = tag.Claim.ClaimId,
                 .ProcedureName = $"{tag.ManagerProcedure.DebtorName}, {tag.ManagerProcedure.ProcedureShortName}",
                 .MessageType =
-                    If(isFirst, Interop.Elrolor.Model.MessageType.ClaimAdded, Interop.Elrolor.Model.MessageType.ClaimIn),
-                .ArbitralDecreeType = Interop.Elrolor.Model.ArbitralDecreeType.Undefined,
+                    If(isFirst, Global.Interop.Elrolor.Model.MessageType.CreditorsDemandRegistered, Global.Interop.Elrolor.Model.MessageType.ReceivingCreditorDemand2),
+                .ArbitralDecreeType = Global.Interop.Elrolor.Model.ArbitralDecreeType.None,
                 .MessageNumber = efrsbInfo.MessageNumber,
                 .MessageDate = efrsbInfo.MessageDate,
                 .MessageGuidText = efrsbInfo.MessageGuidText?.ToString().Replace("-", "")
             }
             With newDataAboutMessageEfrsbForm
-                .EventName = DataAboutMessageEfrsbController.GetEventName(.MessageType, Interop.Elrolor.Model.ArbitralDecreeType.Undefined)
+                .EventName = DataAboutMessageEfrsbController.GetEventName(.MessageType, Global.Interop.Elrolor.Model.ArbitralDecreeType.None)
                 ' Must run before the tooltip, which reads NeedOccurrenceDate and EstimatedDate.
                 SetManagerProcedureEventDates(newDataAboutMessageEfrsbForm, tag, isFirst)
                 .EventToolTipText = DataAboutMessageEfrsbController.GetCreditorClaimEventToolTipText(.NeedOccurrenceDate,
@@ -322,9 +322,9 @@ Namespace App.Analytics.History
         End Function
 
         Public Function OpenClaimProps(tabItem As TabItemInfo, Optional parentWindow As IWin32Window = Nothing) As Boolean Implements IBridgeCreditorClaimTab.OpenClaimProps
-            Dim editVisibility = New ManagerProcedureForms.J11.ClaimPropsOptions
-            editVisibility.HideItem(ManagerProcedureForms.J11.ClaimPropsOption.HidePenaltiesButton). _
-                HideItem(ManagerProcedureForms.J11.ClaimPropsOption.HideMultiplyAddButton)
+            Dim editVisibility = New CreditorClaimForm.SettingFlagsBuilder
+            editVisibility.AddFlag(CreditorClaimForm.FormSetting.HidePenaltiesButton). _
+                AddFlag(CreditorClaimForm.FormSetting.HideMultiplyAddButton)
             Return ManagerProcedureForms.ClaimWorkflow.EditClaimFromTab(tabItem, editVisibility, parentWindow)
         End Function
 
