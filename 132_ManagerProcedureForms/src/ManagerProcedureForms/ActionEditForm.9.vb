@@ -315,7 +315,7 @@ Namespace ManagerProcedureForms
                 If .CurrentRowIndex >= 0 Then
                     Dim procedureState As ValidationState = LicenseManager3.GetProcedureState(_procedureId)
                     Dim archiveId As Guid = CType(.Item(.CurrentRowIndex, 0), Guid)
-                    If procedureState <> ValidationState.Valid Then
+                    If procedureState <> ValidationState.OKState Then
                         Dim documentId As Guid = DocumentArchiveBO.GetByID(archiveId).DocumentArchive(0).document_id
                         If GetHiddenFormIds().Contains(documentId) Then
                             ' A warning state only warns and then still opens the document. Any

@@ -31,7 +31,7 @@ Partial Public Class ActionDocumentForm
         ' Procedure state is checked only for agenda document types. A warning state shows a
         ' message and continues, and any other non-normal state shows the read-only dialog and
         ' stops.
-        If procedureState <> ItemState.Normal AndAlso alAgendaIds.Contains(_state.StateT.CurrentItemT.Id) Then
+        If procedureState <> ItemState.OKState AndAlso alAgendaIds.Contains(_state.StateT.CurrentItemT.Id) Then
             If procedureState = ItemState.WarningState Then
                 Alert.Warning(Me, Settings.Instance.ProcedureWarningOnlyMessage)
             Else

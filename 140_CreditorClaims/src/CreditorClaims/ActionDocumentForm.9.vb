@@ -147,7 +147,7 @@ Partial Public Class ActionDocumentForm
                 ' WarningState shows a warning and still opens the document. Any other non-OK
                 ' state shows the read-only message and returns before opening and before any
                 ' statistics are sent.
-                If (manProcMonitoringState <> ItemState.OK) Then
+                If (manProcMonitoringState <> ItemState.OKState) Then
 
                     Dim generationId As Guid = OBVEVO.Data.BO.DocumentArchiveBO.GetByID(genID).DocumentArchive(0).document_id
 

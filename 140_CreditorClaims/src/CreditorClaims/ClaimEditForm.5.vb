@@ -341,7 +341,7 @@ Partial Public Class ClaimEditForm
 
     Private Sub ValidateClaimFields(ByVal sender As Object, ByVal e As EventArgs) Handles cbCommitment.TextChanged
         Try
-            RefreshClaimFields(ClaimSortField.Commitment)
+            RefreshClaimFields(ClaimSortField.ClaimCommitment)
         Catch ex As Exception
             _log.Error("Error", ex)
         End Try

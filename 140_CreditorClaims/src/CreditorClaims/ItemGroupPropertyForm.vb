@@ -54,8 +54,8 @@ Public Class ItemGroupPropertyForm
     End Sub
 
     Private Sub FillAssetTypes()
-        ComboBoxTypeAssert.Items.Add(New AssetTypeItem(AssetsType.NonCurrentAssets))
-        ComboBoxTypeAssert.Items.Add(New AssetTypeItem(AssetsType.CurrentAssets))
+        ComboBoxTypeAssert.Items.Add(New AssetTypeItem(AssetsType.Estate))
+        ComboBoxTypeAssert.Items.Add(New AssetTypeItem(AssetsType.Stock))
     End Sub
 
     Private Sub RefreshParentGroups()
@@ -143,7 +143,7 @@ Public Class AssetTypeItem
 
     Public Overrides Function ToString() As String
         ' Any value other than NonCurrentAssets shows the current-assets text.
-        If _value = AssetsType.NonCurrentAssets Then
+        If _value = AssetsType.Estate Then
             ToString = NonCurrentAssetsText
         Else
             ToString = CurrentAssetsText

@@ -120,7 +120,7 @@ Public Class RegistryCreditorController
             Return New OBVEVO.UIBase.Action() { _
                     RegistryActions.PrintRegistryAction _
                     , RegistryActions.DeleteCreditorAction _
-                    , RegistryActions.CreditorOtherMenu(Me.TypeDeptor)
+                    , RegistryActions.GetCreditorOtherMenu(Me.TypeDeptor)
                     }
         End Get
     End Property
@@ -135,7 +135,7 @@ Public Class RegistryCreditorController
             Return New OBVEVO.UIBase.Action() { _
                     RegistryActions.CreditorPropsAction _
                     , RegistryActions.DeleteCreditorAction _
-                    , RegistryActions.CreditorOtherMenu(Me.TypeDeptor)
+                    , RegistryActions.GetCreditorOtherMenu(Me.TypeDeptor)
                     }
         End Get
     End Property

@@ -18,6 +18,9 @@ namespace GARTARO.Domain
         /// <summary>
         /// Отменена.
         /// </summary>
-        Ignored
+        Ignored,
+
+        // apph2: the backup reminder the program sets itself, before the user confirms it.
+        NotConfirmed
     }
 }

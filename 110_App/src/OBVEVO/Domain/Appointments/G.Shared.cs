@@ -65,5 +65,7 @@ namespace OBVEVO.Domain.Debtor {
     public enum DebtorLeaderType {
         Physical = 1,
         Juradical = 2,
+        // apph2: no leader given (the value 0 the other two leave free).
+        NotDefined = 0,
     }
 }
