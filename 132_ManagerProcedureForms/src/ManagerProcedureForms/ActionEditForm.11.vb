@@ -438,7 +438,7 @@ Namespace ManagerProcedureForms
           ' Creditor registries are handled by their own form. Nothing below runs for them,
           ' including the analytics event.
           If State.StateT.CurrentItemT.Kind = DBCommon.DocumentType.CreditorRegistry Then
-            Dim registryForm As New CreditorRegistryForm(_procedureId, _managerId, _procedureId2, ContextId, FolderId)
+            Dim registryForm As New RegistryParamsForm(_procedureId, _managerId, _procedureId2, ContextId, FolderId)
             registryForm.ShowDialog(Me)
             Return
           End If

@@ -38,8 +38,8 @@ Partial Public Class ActionEditForm
 		For Each id As Guid In _generationContext.arDIds
 			Dim deptorDebitor As DeptorsDebtDS = DeptorDebtsBO.GetByID(id, Nothing)
 			Dim propMac As InternalDS = CType(_generationContext.paramCache.Copy(), InternalDS)
-			For Each drProp As DataRow In propMac.Props.Rows
-				Dim dr As DataRow = CType(drProp, DataRow)
+			For Each drProp As System.Data.DataRow In propMac.Props.Rows
+				Dim dr As System.Data.DataRow = CType(drProp, System.Data.DataRow)
 				' Only keys whose first dot-separated segment is "debitor", in any letter case,
 				' are considered.
 				Dim debt As String() = CStr(dr(2)).Split(CChar("."))

@@ -335,7 +335,7 @@ Public Class RegistryController
     Private Function HistoryListInfo(ByVal manProcId As Guid, ByVal periodBegin As DateTime, ByVal periodEnd As DateTime) As IEnumerable(Of GARTARO.Data.CS.Documents.ExportExcel.Model.CreditorClaimHistory.HistoryRowExcelModel)
         Try
             Dim result As New List(Of GARTARO.Data.CS.Documents.ExportExcel.Model.CreditorClaimHistory.HistoryRowExcelModel)
-            Using selectCommand As IDbCommand = (New CreditorClaimHistoryDAO(DB.g_Connection)).SelectCommand
+            Using selectCommand As IDbCommand = (New CreditorClaimHistoryDAO(DB.g_Connection)).SelectAllCommand
                 selectCommand.CommandText = GetPeriodHistorySQL()
                 ' Parameters are added in the order their placeholders appear in the SQL text.
                 ' Keep that order if the text changes, because some providers bind parameters by
@@ -362,7 +362,7 @@ Public Class RegistryController
     Private Function GetCreditorInfo(ByVal manProcId As Guid) As IEnumerable(Of GARTARO.Data.CS.Documents.ExportExcel.Model.Creditor.CreditorRowExcelModel)
         Try
             Dim result As New List(Of GARTARO.Data.CS.Documents.ExportExcel.Model.Creditor.CreditorRowExcelModel)
-            Using selectCommand As IDbCommand = (New CreditorClaimHistoryDAO(DB.g_Connection)).SelectCommand
+            Using selectCommand As IDbCommand = (New CreditorClaimHistoryDAO(DB.g_Connection)).SelectAllCommand
                 selectCommand.CommandText = GetCreditorListSQL()
                 selectCommand.AddParameterWithValue("@manproc_id", manProcId, DbType.Guid)
                 Using reader As IDataReader = selectCommand.ExecuteReader()
@@ -430,7 +430,7 @@ Public Class RegistryController
             Return
         End Try
 
-        Dim form As New CreditorRegistryForm(Me.AMAState.ManProcId, Global.CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, Global.CreditorClaims.WorkspaceState.CurrentUser.Id)
+        Dim form As New RegistryParamsForm(Me.AMAState.ManProcId, Global.CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, Global.CreditorClaims.WorkspaceState.CurrentUser.Id)
         form.ShowDialog()
     End Sub
 

@@ -353,7 +353,7 @@ Namespace CreditorClaims
 				' caller's Any() does not touch the database again.
 				Dim rows As New List(Of GARTARO.Data.CS.Documents.ExportExcel.Model.CreditorClaimHistory.HistoryRowExcelModel)()
 
-				Using command As IDbCommand = (New OBVEVO.Data.DAO.CreditorClaimHistoryDAO(OBVEVO.Data.DB.g_Connection)).SelectCommand
+				Using command As IDbCommand = (New OBVEVO.Data.DAO.CreditorClaimHistoryDAO(OBVEVO.Data.DB.g_Connection)).SelectAllCommand
 					command.CommandText = GetHistoryListQuery()
 
 					command.AddParameterWithValue("@manproc_id", manproc_id, DbType.Guid)
