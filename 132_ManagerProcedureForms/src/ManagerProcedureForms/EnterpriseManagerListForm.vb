@@ -91,7 +91,7 @@ Partial Public Class EnterpriseManagerListForm
 
 
     Private Sub Toolbar()
-        ToolBarHelper.SetUpToolBar(toolbarMain, _controller.Actions, Me, (New IconList).GetType())
+        ToolBarHelper.SetUpToolBar(toolbarMain, _controller._toolbarActions, Me, (New IconList).GetType())
         SetupSearchControl()
     End Sub
 
@@ -108,7 +108,7 @@ Partial Public Class EnterpriseManagerListForm
 
         ' This reads the grid settings through the controller's ParentControl, so SetupGrid and
         ' the controller must both exist before Toolbar runs.
-        For Each column As OBVEVO.Common.CS.USettings.ColumnSettings In _controller.ParentControl._gridConfig.GetVisibleColumns
+        For Each column As OBVEVO.Common.CS.USettings.ColumnSettings In _controller.ParentControl.ManagerGridSettings.GetVisibleColumns
             _searchControl.AddItem(column.Title, column.Name)
         Next
 

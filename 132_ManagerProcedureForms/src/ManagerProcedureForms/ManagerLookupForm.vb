@@ -152,7 +152,7 @@ Public Class ManagerLookupForm
             If (CType(row.Cells("manager_id").Value, Guid) = WorkspaceState.CurrentManagerId) Then
                 Me.ManagerSelectorGrid.Grid.SelectedRows.Clear()
                 Me.ManagerSelectorGrid.Grid.SelectedRows.Add(row)
-                ' Setting CurrentRow raises CurrentRowChanged, so lookupState.CurrentRow follows
+                ' Setting CurrentRow raises CurrentRowChanged, so lookupState.Row follows
                 ' this preselection. If no row holds the current manager's id, nothing is
                 ' selected.
                 Me.ManagerSelectorGrid.Grid.CurrentRow = row
@@ -235,7 +235,7 @@ Public Class ManagerLookupForm
         ManagerSelectorGrid.Grid.BorderStyle = System.Windows.Forms.BorderStyle.None
         ManagerSelectorGrid.Grid.FixedHeaderRows.Clear()
 
-        ' This keeps lookupState.CurrentRow in step with the grid, and ManagerID is read from that
+        ' This keeps lookupState.Row in step with the grid, and ManagerID is read from that
         ' state.
         AddHandler ManagerSelectorGrid.Grid.CurrentRowChanged, AddressOf Me.OnCurrentRowChanged
     End Sub
@@ -245,9 +245,9 @@ Public Class ManagerLookupForm
     ''' </summary>
     Private Sub OnCurrentRowChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If (Me.ManagerSelectorGrid.Grid.CurrentRow Is Nothing) Then
-            Me.lookupState.CurrentRow = Nothing
+            Me.lookupState.Row = Nothing
         Else
-            Me.lookupState.CurrentRow = CType(Me.ManagerSelectorGrid.Grid.CurrentRow, Xceed.Grid.DataRow)
+            Me.lookupState.Row = CType(Me.ManagerSelectorGrid.Grid.CurrentRow, Xceed.Grid.DataRow)
         End If
     End Sub
 

@@ -151,7 +151,7 @@ Public Class TemplateListForm
         SetWindowsSettings()
 
         AddHandler BaseXceedListControl1.Grid.CurrentRowChanged, AddressOf CurrentRowChanged
-        ToolBarHelper.SetUpToolBar(SmartToolBar1, _controller.khz, Me, (New IconList).GetType())
+        ToolBarHelper.SetUpToolBar(SmartToolBar1, _controller.MainActions, Me, (New IconList).GetType())
 
         _groupByCombo = CType(SmartToolBar1.Items("GroupBy"), ComboBoxTool)
         _groupByCombo.Width = 250
@@ -236,9 +236,9 @@ Public Class TemplateListForm
 
         ' The combo box mirrors whichever grouping command the controller has checked.
         If Controller.CheckedCommand("GroupByAction") Then
-            _groupByCombo.SelectedItem = _groupByCombo.Items(TemplateController.vb.B.Command)
+            _groupByCombo.SelectedItem = _groupByCombo.Items(TemplateController.ActionDefinitions.GroupByActionAction.Command)
         Else
-            _groupByCombo.SelectedItem = _groupByCombo.Items(TemplateController.vb.a.Command)
+            _groupByCombo.SelectedItem = _groupByCombo.Items(TemplateController.ActionDefinitions.GroupByCategoryAction.Command)
         End If
 
         UpdateTitle()
