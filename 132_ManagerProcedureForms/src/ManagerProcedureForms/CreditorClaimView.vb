@@ -239,7 +239,7 @@ Public Class CreditorClaimView
     ''' </summary>
     Private Function GetHintsText() As String
         Dim hints As String = "* Р - имеется связанный расход"
-        If OBVEVO.Data.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(Me.AMAState.ProcedureID, Nothing) Then
+        If GARTARO.Data.CS.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(Me.AMAState.ProcedureID) Then
             hints &= ", З - расход на залоговое имущество"
         End If
         hints &= ", Н - не учитывается в массовом погашении"

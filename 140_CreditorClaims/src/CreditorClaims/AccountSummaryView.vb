@@ -461,7 +461,7 @@ Partial Public Class AccountSummaryView
 
     Private Function GetTableMarkers() As String
         Dim result As String = "- номер очереди связанного текущего требования, П - расход на процедуру"
-        If OBVEVO.Data.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(AMAState.ProcedureID, Nothing) Then
+        If GARTARO.Data.CS.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(AMAState.ProcedureID) Then
             result += ", З - расход на залоговое имущество"
         End If
         Return result
