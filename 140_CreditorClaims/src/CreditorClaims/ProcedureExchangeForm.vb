@@ -54,8 +54,8 @@ Partial Public Class ProcedureExchangeForm
     Public Function GetSupportIsActive() As Boolean Implements IExternalNewProcedureExchange.GetSupportIsActive
         ' Support info is refreshed first so MaxSupportDate is current; a date equal to now still
         ' counts as active.
-        SupportHelper.GetSupportInfo()
-        Return SupportHelper.MaxSupportDate >= DateTime.Now()
+        WorkspaceState.InitializeLicense()
+        Return WorkspaceState.MaxSupportDate >= DateTime.Now()
     End Function
 
     Public Function GetIsTrial() As Boolean Implements IExternalNewProcedureExchange.GetIsTrial

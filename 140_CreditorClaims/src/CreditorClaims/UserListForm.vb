@@ -84,11 +84,11 @@ Public Class UserListForm
     Private Sub btnDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDelete.Click
         If Me.ctlList.SelectedItems.Count = 0 Then Exit Sub
         Dim user_id As System.Guid = CType(ctlList.SelectedItems(0).Tag, System.Guid)
-        If [GALRIRIX].AMA.Common.Alert.YesNo(Me, "Вы уверены что хотите удалить этого пользователя?") = False Then Exit Sub
+        If OBVEVO.Common.Alert.YesNo(Me, "Вы уверены что хотите удалить этого пользователя?") = False Then Exit Sub
         Try
             OBVEVO.Data.BO.UserBO.Delete(user_id)
             ' Sent only when Delete returned without an exception.
-            CType([GALRIRIX].AMA.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart( _
+            CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart( _
                     Interop.Datamart.DMStatisticSections.FormUsersDeleteUser, Nothing)
         Catch ex As System.Exception
             OBVEVO.Common.Alert.ShowErrorBox(ex)
