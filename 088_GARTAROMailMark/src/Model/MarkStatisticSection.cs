@@ -16,6 +16,8 @@ namespace GARTARO.MailMark.Model
         /// <summary>
         /// Новая отметка
         /// </summary>
-        AddNewMark
+        AddNewMark,
+        // apph2: the list of marks opened (the incoming mail's controller reports it).
+        MarkListForm
     }
 }

@@ -115,7 +115,7 @@ Public Class MailInController
                         Select Case Sum
                             Case MarkStatisticSection.MarkListForm
                                 DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, 403)
-                            Case MarkStatisticSection.AddMark
+                            Case MarkStatisticSection.AddNewMark
                                 DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, 402)
                             Case Else
                                 Throw New ArgumentException("Неизвстная метка статистики")
@@ -446,9 +446,9 @@ Public Class MailInController
                 Else
                     DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(173, Nothing)
                     Dim AMO As New MailExcelTable(WorkspaceState.CurrentManagerId, xlsFormExportExcel.exportExcelModel)
-                    Dim xlsController As New ExportExcelController(AMAState.MainForm, AMO)
-                    Dim fp As New FormProgress("Генерация документа", New OBVEVO.Common.CS.Sys.ThreadProc(AddressOf xlsController.DoCreateDocument))
-                    fp.StartGeneratingProcess()
+                    Dim xlsController As New GARTARO.Data.CS.Documents.ExportExcel.ExportExcelController(AMAState.MainForm, AMO)
+                    Dim fp As New FormProgress("Генерация документа", xlsController)
+                    xlsController.StartGeneratingProcess()
                     fp.ShowDialog(AMAState.MainForm)
                 End If
             End If

@@ -55,7 +55,7 @@ Public Class WorkModeDialog
         Process.Start("mailto:" & Settings.Instance.SupportEmail)
     End Sub
     Private Sub btnChooseDB_Click(sender As Object, e As System.EventArgs) Handles btnChooseDB.Click
-        Dim dbconf As New AdminForm : dbconf.Controller.DialogChooseDBAfterActivation(Me)
+        Dim dbconf As New AdminForm : DirectCast(dbconf.Controller, OBVEVO.ServiceAdmin.AdminController).DialogChooseDBAfterActivation(Me)
 
     End Sub
 #End Region
