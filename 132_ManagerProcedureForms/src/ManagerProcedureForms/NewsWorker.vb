@@ -14,7 +14,7 @@ Namespace ManagerProcedureForms
         Public Sub New()
             _log = log4net.LogManager.GetLogger(Me.GetType())
             ' One day in seconds: 86400.
-            apg = TimeSpan.FromDays(1).TotalSeconds
+            _repeatSeconds = TimeSpan.FromDays(1).TotalSeconds
 
         End Sub
 
@@ -88,7 +88,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Protected Overrides Sub DoWork()
-            mqh()
+            StartWorker()
         End Sub
 
     End Class

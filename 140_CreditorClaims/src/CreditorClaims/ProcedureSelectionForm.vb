@@ -758,7 +758,7 @@ Namespace CreditorClaims
                         For Each dept In deptorFromDB.Deptor
                             If BO.ManagerProcedureBO.GetByDeptorId(dept.deptor_id, True).ManagerProcedure.Count > 0 Then
                                 ' в АМА уже есть данная процедура, не откроем форму создания новой процедуры
-                                Invoke(New NewsDialog.VoidCallback(Sub()
+                                Invoke(New ManagerSearchBridge.VoidCallback(Sub()
                                                                        Alert.Warning(Me, "Такая процедура уже существует!")
                                                                    End Sub))
                                 ' The string "False" is the failure marker; the completion handler
@@ -768,7 +768,7 @@ Namespace CreditorClaims
                             End If
                         Next
                     ElseIf Not CanAddStore(descriptionFromProcedure.ManagerId) Then
-                        Invoke(New NewsDialog.VoidCallback(Sub()
+                        Invoke(New ManagerSearchBridge.VoidCallback(Sub()
                                                                Alert.Warning(Me, "ВНИМАНИЕ! В текущей регистрации программы исчерпано максимальное число предприятий." & vbNewLine & _
                                                                              "Создание нового предприятия ЗАПРЕЩЕНО! Обратитесь в сервисный центр.")
                                                            End Sub))
@@ -859,7 +859,7 @@ Namespace CreditorClaims
                 errorMessage.AppendLine("Произошла ошибка при подготовке данных выбранной процедуры")
                 errorMessage.AppendLine()
                 errorMessage.Append("Попробуйте зарегистрировать эту процедуру позже, либо зарегистрируйте ее вручную, нажав кнопку ""Перейти к старой форме""")
-                Invoke(New NewsDialog.VoidCallback(Sub() Alert.Warning(Me, errorMessage.ToString())))
+                Invoke(New ManagerSearchBridge.VoidCallback(Sub() Alert.Warning(Me, errorMessage.ToString())))
                 e.Result = New BwArgs(workerArgs.CallbackId, "False")
             End Try
         End Sub
