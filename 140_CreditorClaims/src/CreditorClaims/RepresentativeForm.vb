@@ -202,6 +202,20 @@ Partial Public Class RepresentativeForm
         End If
     End Sub
 
+    ''' <summary>
+    ''' Copies the fields into the row FillControls read them from; a status text of no listed
+    ''' status is kept as the custom status.
+    ''' </summary>
+    Private Sub BeforeSave()
+        SetDbValue(Row, "name", txtName.Text, DBTypeEnum.String)
+        SetDbValue(Row, "passport", txtPassport.Text, DBTypeEnum.String)
+        SetDbValue(Row, "address", txtAddress.Text, DBTypeEnum.String)
+        SetDbValue(Row, "document", txtDoverenost.Text, DBTypeEnum.String)
+        Dim status As StatusRepr = AssemblyRepresentativeBO.GetStatus(cmbReprStatus.Text)
+        SetDbValue(Row, "status", CInt(status).ToString(), DBTypeEnum.Integer)
+        SetDbValue(Row, "custom_status", If(status = StatusRepr.Иной, cmbReprStatus.Text, String.Empty), DBTypeEnum.String)
+    End Sub
+
     Private Function IsDataValid() As Boolean
         Dim context = New OBVEVO.Common.Validation.ValidationContext(Me.tolValidation)
         context.ValidateRequired(Me.txtName, -1, False)
