@@ -491,7 +491,7 @@ Namespace ManagerProcedureForms
 
     Public Sub DisposeTabs(sender As Object, e As EventArgs) Handles Me.FormClosed
       ' Unsubscribes so later DocumentsChange events do not call RefreshTabs on a closed form.
-      RemoveHandler DocumentList.DocumentsChange, AddressOf RefreshTabs
+      RemoveHandler ActionDocumentList.DocumentsChangeEvent, AddressOf RefreshTabs
       tabDoc.Dispose()
       tabGeneral.Dispose()
       tabArchive.Dispose()

@@ -255,7 +255,7 @@ Partial Public Class ActionEditForm
         Dim accounts = DeptorAccountBO.GetByDeptorId(ContextId, Nothing)
         Dim haloan As Boolean = False
         If accounts.DeptorAccount.Count > 0 Then
-            For Each d In accounts.DeptorAccount
+            For Each d As DeptorAccountDS.DeptorAccountRow In accounts.DeptorAccount
                 ' The result is True when any account has type 1. Rows with a null type are
                 ' skipped, and no accounts gives False.
                 If Not d.Isaccount_typeNull AndAlso d.account_type = 1 Then

@@ -506,11 +506,11 @@ Partial Public Class ActionEditForm
     End Sub
 
     Private Sub SubscribeDocumentsChanged()
-        DocumentsList.F(_procedureId2, _actionId, IsBuilder)
+        DocumentsList.SetContext(_procedureId2, _actionId, IsBuilder)
         ' Removing the handler before adding it keeps exactly one subscription when the form is
         ' bound more than once. Removing a handler that is not attached does nothing.
-        RemoveHandler DocumentList.DocumentsChangeEvent, AddressOf RefreshTabs
-        AddHandler DocumentList.DocumentsChangeEvent, AddressOf RefreshTabs
+        RemoveHandler ActionDocumentList.DocumentsChangeEvent, AddressOf RefreshTabs
+        AddHandler ActionDocumentList.DocumentsChangeEvent, AddressOf RefreshTabs
     End Sub
 
 #Region "Найти параметр по имени"

@@ -172,7 +172,7 @@ Namespace ManagerProcedureForms
             ' statement and procedure.
             row.manager_procedure_id = creditorStatement.ManProcId
             row.item_id = creditorStatement.Id
-            row.item_type = CShort(AllViolationsSVItemType.CreditorStatement)
+            row.item_type = CShort(GARTARO.EFRSB.DB.Models.ItemType.ACAPStatement)
             Dim efrsbDemandDAO As New GARTARO.EFRSB.DB.DAO.EfrsbDemandDAO(dataConnection)
             ' The Added state set when the row was created selects insert, while a row loaded from
             ' the database takes the update path.
