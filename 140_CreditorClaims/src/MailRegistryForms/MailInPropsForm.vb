@@ -1594,11 +1594,8 @@ Public Class MailInPropsForm
             If CInt(comboTypeRequest.SelectedValue) = 3 Then
                 Try
                     If valvinia.[mod].evrono.[Module].FileCheck(item.FullFilePath) Then
-                        Using evronoForm As Form = valvinia.[mod].evrono.binded.[Module].ImportPackage(item.FullFilePath, True, DB.g_Connection.ConnectionString, Me, _manProcId)
-                            evronoForm.Owner = Me
-                            evronoForm.StartPosition = FormStartPosition.CenterScreen
-                            evronoForm.ShowDialog()
-                        End Using
+                        ' ImportPackage shows the module's form modally over this one, centred on the screen.
+                        valvinia.[mod].evrono.binded.[Module].ImportPackage(item.FullFilePath, True, DB.g_Connection.ConnectionString, Me, _manProcId)
                     End If
                 Catch ex As Exception
                     _log.Error("Ошибка формы модуля evrono: {0}", ex)
