@@ -232,7 +232,7 @@ Public Class DocumentActions2
 				ga.SendAction("Финансовый анализ ФЛ.", "Показывать требования кредиторов, не включенные в реестр", "Финансовый анализ ФЛ с требованиями кредиторов, не включенными в реестр")
 			End If
 			Dim SM As New FinancialReportGenerator(state.ManProcId, WorkspaceState.CurrentManagerId, state.DebtorID, WorkspaceState.CurrentUser.Id, True, data, state.MainForm)
-			Dim saveProcess As New FormProgress("Генерация документа", AddressOf SM.Process)
+			Dim saveProcess As New FormProgress("Генерация документа", SM)
 			saveProcess.StartPosition = FormStartPosition.CenterParent
 			' The flag is passed to Start before the progress dialog is shown. ShowDialog then
 			' blocks until that dialog closes.
