@@ -382,7 +382,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Private Sub DeleteArchiveDocuments()
-            Dim _actionBO As ActionBO
+            Dim _actionBO As ActionDS
             _actionBO = ActionBO.GetById(_actionId)
             _actionBO.Action(0).manproc_id = _procedureId
 
@@ -416,7 +416,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Sub RenameArchiveDocument()
-            Dim _actionBO As ActionBO
+            Dim _actionBO As ActionDS
             _actionBO = ActionBO.GetById(_actionId)
             _actionBO.Action(0).manproc_id = _procedureId
 
