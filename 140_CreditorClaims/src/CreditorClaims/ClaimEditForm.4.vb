@@ -104,6 +104,11 @@ Partial Public Class ClaimEditForm
         Next
     End Sub
 
+    ''' <summary>A sort menu item sorts the history by the column its Tag names.</summary>
+    Private Sub OnSortMenuItemClick(ByVal sender As Object, ByVal e As EventArgs)
+        SortHistoryByColumn(CStr(DirectCast(sender, MenuItem).Tag))
+    End Sub
+
     Private Sub ExecuteCommand(ByVal cmd As String)
         Try
             ' ExecuteCommand is also called directly, as with "Sort" from RefreshHistoryGrid, so

@@ -250,7 +250,7 @@ Partial Public Class ContactEditForm
     ''' Вывод связанных должников контакта
     ''' </summary>
     Private Sub ShowDeptorBindings()
-        DeptorBindingList.ShowDeptorsForContact(ContactId)
+        DeptorBindingList.SetContact(ContactId)
     End Sub
 
     Private Sub LoadBankContact(sender As Object, e As EventArgs) Handles LinkSearchBank.TextChanged
