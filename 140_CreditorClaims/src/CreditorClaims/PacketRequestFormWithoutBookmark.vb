@@ -1978,7 +1978,7 @@ Partial Public Class PacketRequestForm
     ''' If ShellExecute throws, the same URL is opened with iexplore.exe after logging.
     ''' </summary>
     Public Sub OpenRegulationContactInstruction() Implements IExternalPacketRequest.OpenRegulationContactInstruction
-        Dim url As String = Interop.Instruction.InstructionUrlHelper.GetUrl(Interop.Instruction.InstructionFile.RegulationContact)
+        Dim url As String = Interop.Instruction.InstructionUrlHelper.GetUrl(Interop.Instruction.InstructionUrlIds.RegulationContact)
         Try
             WinAPIWrapper.ShellExecute(url)
         Catch ex As Exception
