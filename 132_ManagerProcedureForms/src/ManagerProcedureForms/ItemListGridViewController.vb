@@ -50,7 +50,7 @@ Namespace ManagerProcedureForms
 
         Protected Overrides ReadOnly Property CurrentState As GridViewState
             Get
-                Return New ItemListViewState(Me)
+                Return New ItemListPresenter(Me)
             End Get
         End Property
 

@@ -152,14 +152,14 @@ Namespace ManagerProcedureForms
 
         Protected Overrides ReadOnly Property CurrentState() As GridViewState
             Get
-                Return New App.Analytics.History.MailInViewState(Me)
+                Return New App.Hashing.MailInState(Me)
             End Get
         End Property
 
         Public Overrides ReadOnly Property ContentViewState() As GridViewState
             Get
-                ' Throws InvalidCastException if State is not a MailInViewState.
-                Return CType(State, App.Analytics.History.MailInViewState)
+                ' Throws InvalidCastException if State is not a MailInState.
+                Return CType(State, App.Hashing.MailInState)
             End Get
         End Property
 
