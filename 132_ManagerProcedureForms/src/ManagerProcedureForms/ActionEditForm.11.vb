@@ -327,7 +327,7 @@ Namespace ManagerProcedureForms
       LogsController.AddInfoToLogAboutGenerationDocument(_procedureId, FolderId,
                                                          GetSelectedDocument.name, tPath, GetSelectedDocument.document_id, Logs.ActionType.GenerateDocument,
                                                          Logs.SectionType.Documents, "Document")
-      SendStatistic(DMStatisticSections.GenerateDocxDocument)
+      SendStatistic(DMStatisticSections.FormActionPropsGenerateDocumentFromOpenXML)
     End Sub
 
     Private Shared Sub SendStatistic(section As DMStatisticSections)
