@@ -431,7 +431,7 @@ Partial Public Class ActionEditForm
         ' Here the dialog depends only on count, with no package setting. Cancelling deletes the
         ' new order record.
         If count = 1 AndAlso newId <> Guid.Empty Then
-            Dim form As New MailOutProps.MailNumberDialog(_procedureId, newId, CType(TypeDocument.mail_order, Int32), Guid.Empty, False)
+            Dim form As New MailRegistryForms.MailPropertiesForm(_procedureId, newId, CType(TypeDocument.mail_order, Int32), Guid.Empty, False)
             If form.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                 result = New MailOutResult(nmRow.mail_id, form.txtMailNumber.Text)
             Else
@@ -537,7 +537,7 @@ Partial Public Class ActionEditForm
         ' Same as the orders register: single-document transfers ask for the number, and
         ' cancelling removes the new record.
         If count = 1 AndAlso newId <> Guid.Empty Then
-            Dim form As New MailOutProps.MailNumberDialog(_procedureId, newId, CType(TypeDocument.mail_other, Int32), Guid.Empty, False)
+            Dim form As New MailRegistryForms.MailPropertiesForm(_procedureId, newId, CType(TypeDocument.mail_other, Int32), Guid.Empty, False)
             If form.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                 result = New MailOutResult(nmRow.mail_id, form.txtMailNumber.Text)
             Else
