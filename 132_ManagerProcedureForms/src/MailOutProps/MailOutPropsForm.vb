@@ -1959,9 +1959,9 @@ Partial Public Class MailOutPropsForm
         ' Вызываем форму входящего, запрещая его редактировать
         Dim mailInId = mo_MailInDO.MailIn.FirstOrDefault().mail_id
         ' The first incoming letter in mo_MailInDO is opened read-only.
-        Using mailInForm = New MailInPropsForm(mg_ManProcId, mailInId, mg_RelatedId, mg_MailID, False)
-            mailInForm._formSettings = New MailInPropsForm.FormSettings2
-            mailInForm._formSettings.AddFlag(MailInPropsForm.FormFlags.ReadOnlyForm)
+        Using mailInForm = New MailRegistryForms.MailInPropsForm(mg_ManProcId, mailInId, mg_RelatedId, mg_MailID, False)
+            mailInForm._formSettings = New MailRegistryForms.MailInPropsForm.FormSettings2
+            mailInForm._formSettings.AddFlag(MailRegistryForms.MailInPropsForm.FormMode.ReadOnlyForm)
             mailInForm.ShowDialog(Me)
         End Using
     End Sub
