@@ -334,7 +334,7 @@ Partial Public Class MailOutPropsForm
         ob_CurrentIncludeReportOtherData = mo_MailOutRow.include_report_other_data
 
         ' Типы конвертов
-        Dim typeShipmentList = Exchange.CommonManager.RussianPostTypeShipmentList()
+        Dim typeShipmentList = Accounting.PostalMailHelper.GetEnvelopeSizes()
         cmbTypeEnvelope.DataSource = (New BindingSource(typeShipmentList, Nothing))
         cmbTypeEnvelope.DisplayMember = "Value"
         cmbTypeEnvelope.ValueMember = "Key"
@@ -566,7 +566,7 @@ Partial Public Class MailOutPropsForm
         ' mail_registry_id, and MailRegistry(0) requires that row to exist.
         If mo_MailOutRow.russian_post_id <> String.Empty Then
             Dim order As MailRegistryDS = MailRegistryBO.GetById(mg_ManProcId, mo_MailOutRow.mail_registry_id)
-            lblTypeShipmentValue.Text = Exchange.CommonManager.GetTypeShipment(order.MailRegistry(0).mail_type)
+            lblTypeShipmentValue.Text = Accounting.PostalMailHelper.GetMailTypeName(order.MailRegistry(0).mail_type)
             ' Zero weight, declared value or shipping amount are shown blank instead of as "0".
             lblWeightValue.Text = If(mo_MailOutRow.weight <> 0, mo_MailOutRow.weight.ToString + " гр.", "") 'Вес
             txtDeclaredAmount.Text = If(Convert.ToDouble(mo_MailOutRow.declared_amount) <> 0, mo_MailOutRow.declared_amount.ToString, "") ' Объявленная ценность
@@ -805,7 +805,7 @@ Partial Public Class MailOutPropsForm
         ' Setting DataSource and SelectedValue raises comboTypeRequest_SelectedIndexChanged. That
         ' handler changes cbInReportMeasures, the document name and the recipient lookup. The
         ' stored values assigned below must come after it to win.
-        comboTypeRequest.DataSource = Global.Assembly.Views.TypeRequestTable.RequestLabels
+        comboTypeRequest.DataSource = App.Payments.RequestCodes.RequestTitles
         comboTypeRequest.SelectedValue = typeRequest
 
         ' ok_StartValue is cleared around SetMailId so that LoadFromMailRow and ClearRecipient
@@ -1469,7 +1469,7 @@ Partial Public Class MailOutPropsForm
         If comboTypeRequest.SelectedIndex > 0 Then
             If String.IsNullOrEmpty(txtDocumentName.Text) Then
                 txtDocumentName.Text = comboTypeRequest.Text
-            ElseIf Not String.IsNullOrEmpty(Global.Assembly.Views.TypeRequestTable.RequestLabels.FirstOrDefault(Function(item) item.Value.Contains(txtDocumentName.Text)).Value) Then
+            ElseIf Not String.IsNullOrEmpty(App.Payments.RequestCodes.RequestTitles.FirstOrDefault(Function(item) item.Value.Contains(txtDocumentName.Text)).Value) Then
                 txtDocumentName.Text = comboTypeRequest.Text
             ElseIf Alert.YesNo(Me, "Заполнить поле ""Наименование"" в соответствии с указанным типом ответа?") Then
                 txtDocumentName.Text = comboTypeRequest.Text
