@@ -327,7 +327,7 @@ Namespace ManagerProcedureForms
       LogsController.AddInfoToLogAboutGenerationDocument(_procedureId, FolderId,
                                                          GetSelectedDocument.name, tPath, GetSelectedDocument.document_id, Logs.ActionType.GenerateDocument,
                                                          Logs.SectionType.Documents, "Document")
-      SendStatistic(DMStatisticSections.GenerateDocxDocument)
+      SendStatistic(DMStatisticSections.FormActionPropsGenerateDocumentFromOpenXML)
     End Sub
 
     Private Shared Sub SendStatistic(section As DMStatisticSections)
@@ -438,7 +438,7 @@ Namespace ManagerProcedureForms
           ' Creditor registries are handled by their own form. Nothing below runs for them,
           ' including the analytics event.
           If State.StateT.CurrentItemT.Kind = DBCommon.DocumentType.CreditorRegistry Then
-            Dim registryForm As New CreditorRegistryForm(_procedureId, _managerId, _procedureId2, ContextId, FolderId)
+            Dim registryForm As New RegistryParamsForm(_procedureId, _managerId, _procedureId2, ContextId, FolderId)
             registryForm.ShowDialog(Me)
             Return
           End If
@@ -491,7 +491,7 @@ Namespace ManagerProcedureForms
 
     Public Sub DisposeTabs(sender As Object, e As EventArgs) Handles Me.FormClosed
       ' Unsubscribes so later DocumentsChange events do not call RefreshTabs on a closed form.
-      RemoveHandler DocumentList.DocumentsChange, AddressOf RefreshTabs
+      RemoveHandler ActionDocumentList.DocumentsChangeEvent, AddressOf RefreshTabs
       tabDoc.Dispose()
       tabGeneral.Dispose()
       tabArchive.Dispose()

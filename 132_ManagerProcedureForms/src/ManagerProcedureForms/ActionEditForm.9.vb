@@ -315,7 +315,7 @@ Namespace ManagerProcedureForms
                 If .CurrentRowIndex >= 0 Then
                     Dim procedureState As ValidationState = LicenseManager3.GetProcedureState(_procedureId)
                     Dim archiveId As Guid = CType(.Item(.CurrentRowIndex, 0), Guid)
-                    If procedureState <> ValidationState.Valid Then
+                    If procedureState <> ValidationState.OKState Then
                         Dim documentId As Guid = DocumentArchiveBO.GetByID(archiveId).DocumentArchive(0).document_id
                         If GetHiddenFormIds().Contains(documentId) Then
                             ' A warning state only warns and then still opens the document. Any
@@ -382,7 +382,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Private Sub DeleteArchiveDocuments()
-            Dim _actionBO As ActionBO
+            Dim _actionBO As ActionDS
             _actionBO = ActionBO.GetById(_actionId)
             _actionBO.Action(0).manproc_id = _procedureId
 
@@ -416,7 +416,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Sub RenameArchiveDocument()
-            Dim _actionBO As ActionBO
+            Dim _actionBO As ActionDS
             _actionBO = ActionBO.GetById(_actionId)
             _actionBO.Action(0).manproc_id = _procedureId
 
