@@ -64,7 +64,7 @@ Namespace ManagerProcedureForms
 
             Dim IDXBrush As System.Drawing.Brush = New SolidBrush(gridCell.ForeColor)
             ' Same layout as StatusCellViewer, but the code is looked up against TypeRequest.
-            e.Graphics.DrawString(CodeAndDescriptionAttribute.GetDescriptionByCode(gridCell.Value.ToString, GetType(TypeRequest)), gridCell.Font, IDXBrush, New Point(3, offset))
+            e.Graphics.DrawString(CodeAndDescriptionAttribute.GetDescriptionByCode(gridCell.Value.ToString, GetType(UIBase.TypeRequest)), gridCell.Font, IDXBrush, New Point(3, offset))
             Return True
         End Function
     End Class
@@ -94,9 +94,9 @@ Namespace ManagerProcedureForms
             Select Case statusVal
                 Case StatusRequest.Error
                     e.Graphics.DrawImage(UIBase.IconList.GetImage("NotFound.png"), offsetX, offsetY)
-                Case StatusRequest.WaitInQueue
+                Case StatusRequest.InProcess
                     e.Graphics.DrawImage(UIBase.IconList.GetImage("Processing.png"), offsetX, offsetY)
-                Case StatusRequest.Found
+                Case StatusRequest.Done
                     e.Graphics.DrawImage(UIBase.IconList.GetImage("Success.png"), offsetX, offsetY)
             End Select
 

@@ -81,7 +81,7 @@ Namespace OBVEVO.ServiceAdmin
                 Dim prefix As String = "Program Files"
                 Dim adbFileExists As Boolean
 
-                adbFileExists = System.IO.File.Exists(GARTARO.Common.Settings.Instance.ADBPath)
+                adbFileExists = System.IO.File.Exists(OBVEVO.Common.Settings.Instance.ADBPath)
 
                 ' A missing ADB file gives False even if the FM root is under Program Files.
                 If adbFileExists = False Then
@@ -89,12 +89,12 @@ Namespace OBVEVO.ServiceAdmin
                 End If
 
                 ' Case-sensitive substring match anywhere in the path.
-                If GARTARO.Common.Settings.Instance.ADBPath.IndexOf(prefix) <> -1 Then
+                If OBVEVO.Common.Settings.Instance.ADBPath.IndexOf(prefix) <> -1 Then
                     Return True
                 End If
 
-                If System.IO.Directory.Exists(GARTARO.Common.Settings.Instance.AConnectedFMRoot) AndAlso
-                   GARTARO.Common.Settings.Instance.AConnectedFMRoot.IndexOf(prefix) <> -1 Then
+                If System.IO.Directory.Exists(OBVEVO.Common.Settings.Instance.AConnectedFMRoot) AndAlso
+                   OBVEVO.Common.Settings.Instance.AConnectedFMRoot.IndexOf(prefix) <> -1 Then
                     Return True
                 End If
 
