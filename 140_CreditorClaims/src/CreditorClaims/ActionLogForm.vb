@@ -242,11 +242,11 @@ Public Class ActionLogForm
     Private Sub ColumnSort(ColumnName As String)
         Select Case ColumnName
             Case DateColumn.Name
-                _filter.SortBy = UserActionLogSortBy.DateCreate
+                _filter.SortBy = UserActionLogSortBy.DateChange
             Case NameManProcColumn.Name
-                _filter.SortBy = UserActionLogSortBy.ProcedureName
+                _filter.SortBy = UserActionLogSortBy.ManagerProcedureName
             Case AuthorColumn.Name
-                _filter.SortBy = UserActionLogSortBy.UserName
+                _filter.SortBy = UserActionLogSortBy.Author
             Case ActEventColumn.Name
                 _filter.SortBy = UserActionLogSortBy.ActEvent
             Case DescriptionColumn.Name
@@ -548,7 +548,7 @@ Public Class ActionLogForm
             cmbAuthor.Items.Add(UserRow.login)
         Next
 
-        Dim ListProcedure = ManagerProcedureBO.GetAll(Nothing).ManagerProcedure.ToList
+        Dim ListProcedure = ManagerProcedureBO.GetAll().ManagerProcedure.ToList
         ' False sorts before True, so open procedures come first, each group ordered by name.
         Dim ListProceduresOrders = ListProcedure.OrderBy(Function(row) row.closed).ThenBy(Function(row) row.d_name).ToList
         For Each RowProcedure As ManagerProcedureDS.ManagerProcedureRow In ListProceduresOrders
@@ -604,7 +604,7 @@ Public Class ActionLogForm
     Private Sub ExportExcel(Rows As IEnumerable(Of LogsDS.LogsRow))
         Dim exportTable As New ActionLogExcelTable(WorkspaceState.CurrentManagerId, Rows)
         Dim exportController As New ExportExcelController(Me, exportTable)
-        Dim exportThread As New FormProgress("Генерация документа", AddressOf exportController.Run)
+        Dim exportThread As New FormProgress("Генерация документа", exportController)
         exportController.StartGeneratingProcess()
         exportThread.ShowDialog(Me)
     End Sub
@@ -623,7 +623,7 @@ Public Class ActionLogForm
             Dim exportTable As New ActionLogExcelTable(WorkspaceState.CurrentManagerId, rowsCollection, fileName, partIndex + 1)
             Dim exportController As New ExportExcelController(Me, exportTable)
             Dim exportThread As New FormProgress($"Генерация документа часть {partIndex + 1}",
-                                                              AddressOf exportController.Run)
+                                                              exportController)
             exportController.StartGeneratingProcess()
             ' Each progress dialog is modal, so the next part starts only after the previous
             ' dialog closes.

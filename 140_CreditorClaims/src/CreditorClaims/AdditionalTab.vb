@@ -187,7 +187,7 @@ Namespace CreditorClaims
                 ctl.TransferInFavorOfAU = True
             End If
 
-            AMABaseController.Instance.DoSendStatisticToDatamart(DMStatisticSections.OpenInvoiceFromDepositManagementForm, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenInvoiceFromDepositManagementForm, Nothing)
             Dim frmDeposit As New DepositInfoForm(ctl, ManProc.manproc_id, ManProc.procedure_id, Parent)
             frmDeposit.ShowDialog()
             ' The row is changed only on OK, where the new JSON replaces the stored one. On Cancel

@@ -18,7 +18,7 @@ Partial Public Class CreditorClaimForm2
 #Region "Инициализация"
     Private _registryType As Byte 'Тип реестра: общий реестр, закладка, текущ реализация
 
-    Private _existingCoOwnerIds As List(Of Guid)
+    Private _existingCoOwnerIds As List(Of Guid) = New List(Of Guid)
 
 #End Region
 #End Region

@@ -370,11 +370,11 @@ Partial Public Class CreditorClaimForm2
             Dim dr_CreditorRegistry As CreditorRegistryDS.CreditorRegistryRow = CreditorRegistryBO.NewCreditorRegistryRow(registryDS)
             dr_CreditorRegistry.creditor_no = CreditorRegistryBO.GetNextCreditorNumberForBuilding(_managerProcedureId, contactId, buildingId, Nothing)
             If Me.cbInclude.Checked Then
-                dr_CreditorRegistry.number_line = CreditorRegistryBO.GetNextNumberLine(_managerProcedureId, _queueValue, _excludeStatus, buildingId, Nothing)
+                dr_CreditorRegistry.number_line = CreditorRegistryBO.GetNextNumberLine(_managerProcedureId, _creditorType, _excludeStatus, buildingId, Nothing)
             End If
             DBCommon.SetDbValue(dr_CreditorRegistry, "date_in", Me.txtDateIn.Text, DBCommon.DBTypeEnum.Date)
             dr_CreditorRegistry.contact_id = contactId
-            dr_CreditorRegistry.queue = _queueValue
+            dr_CreditorRegistry.queue = _creditorType
             dr_CreditorRegistry.part = _excludeStatus
             dr_CreditorRegistry.manproc_id = _managerProcedureId
             dr_CreditorRegistry.building_id = buildingId
@@ -404,7 +404,7 @@ Partial Public Class CreditorClaimForm2
                     dr_CreditorRegistry.creditor_no = CreditorRegistryBO.GetNextCreditorNumberForBuilding(_managerProcedureId, contactId, buildingId, Nothing)
                 End If
                 If dr_CreditorRegistry.Isnumber_lineNull OrElse String.IsNullOrEmpty(dr_CreditorRegistry.number_line) Then
-                    dr_CreditorRegistry.number_line = CreditorRegistryBO.GetNextNumberLine(_managerProcedureId, _queueValue, _excludeStatus, Guid.Empty, Nothing)
+                    dr_CreditorRegistry.number_line = CreditorRegistryBO.GetNextNumberLine(_managerProcedureId, _creditorType, _excludeStatus, Guid.Empty, Nothing)
                 End If
             End If
         End If

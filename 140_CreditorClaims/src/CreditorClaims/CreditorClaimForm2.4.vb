@@ -29,11 +29,11 @@ Partial Public Class CreditorClaimForm2
             crRow.creditor_no = CreditorRegistryBO.GetNextCreditorNumberForBuilding(_managerProcedureId, contactId, buildingId, Nothing)
             If cbInclude.Checked Then
                 ' A line number is assigned only to included claims.
-                crRow.number_line = CreditorRegistryBO.GetNextNumberLine(_managerProcedureId, _queue, _excludeStatus, buildingId, Nothing)
+                crRow.number_line = CreditorRegistryBO.GetNextNumberLine(_managerProcedureId, _creditorType, _excludeStatus, buildingId, Nothing)
             End If
             DBCommon.SetDbValue(crRow, "date_in", txtDateIn.Text, DBCommon.DBTypeEnum.Date)
             crRow.contact_id = contactId
-            crRow.queue = _queue
+            crRow.queue = _creditorType
             crRow.part = _excludeStatus
 
             crRow.manproc_id = _managerProcedureId
@@ -130,7 +130,7 @@ Partial Public Class CreditorClaimForm2
                 ' from the existing claim. It takes building and contact from that claim's
                 ' registry entry.
                 CreditorClaimBO.CloneBuildingClaimFieldValue(CRow, crr)
-                _queue = crr._queue
+                _creditorType = crr._queue
                 _excludeStatus = crr._part
 
                 CreditorRegistryBO.GetById(CRow.registry_id, ds, Nothing)
@@ -171,7 +171,7 @@ Partial Public Class CreditorClaimForm2
             CreditorClaimBO.GetById(_claimId, _originalDataSet, Nothing)
             CreditorClaimBO.GetById(_claimId, _registryData, Nothing)
             crr = _registryData.CreditorClaim(0)
-            _queue = crr._queue
+            _creditorType = crr._queue
             _excludeStatus = crr._part
 
             ' An archive copy can be made only from an included, non-archived root claim.
@@ -504,8 +504,8 @@ Partial Public Class CreditorClaimForm2
     End Sub
 
     Private Sub LoadHistory()
-        ' History is loaded only when _queue is non-zero.
-        If _queue = 0 Then Return
+        ' History is loaded only when _creditorType is non-zero.
+        If _creditorType = 0 Then Return
         _registryData.CreditorClaimHistory.Clear()
         Dim crr As CreditorRegistryDS.CreditorClaimRow
         crr = _registryData.CreditorClaim(0)
@@ -515,7 +515,7 @@ Partial Public Class CreditorClaimForm2
             CreditorClaimHistoryBO.GetListByClaimID(_claimId, Date.MaxValue, _registryData, Nothing)
         Else
             ' _groupRegistryData is filled only here, and LoadCoOwners reads it for grouped
-            ' claims. For those claims this must run first, and with _queue = 0 it is never
+            ' claims. For those claims this must run first, and with _creditorType = 0 it is never
             ' filled.
             _groupRegistryData = CreditorClaimBO.GetByClaimGroupId(crr.claim_group_id, Nothing)
             For Each cc As CreditorRegistryDS.CreditorClaimRow In _groupRegistryData.CreditorClaim
@@ -550,7 +550,7 @@ Partial Public Class CreditorClaimForm2
             End If
         End If
         ' The list is appended to, not replaced, on each call.
-        _claimsContactsIDListSaved.AddRange(_coOwnerIds)
+        _existingCoOwnerIds.AddRange(_coOwnerIds)
     End Sub
 
     Private Sub BuildSortMenu(ByVal g As DataGrid, ByVal menu As ContextMenu, ByVal ClickEvent As EventHandler)

@@ -551,7 +551,7 @@ Namespace CreditorClaims
                 Dim searchUrl As String = $"{Settings.Instance.ALinkAnalytics}/rest/company?auth_token={searchToken}&query=%QUERY&limit=40&offset=0&ver={analyticVer}&options[category]=&options[region]=&options[city]=&options[street]=&options[ogrn]=&options[inn]=&options[okpo]=&options[bik]=&options[kpp]=&options[court]="
 
                 ' Support counts as active until MaxSupportDate has passed.
-                Dim supportIsActive As Boolean = AMABaseController.MaxSupportDate >= Date.Now
+                Dim supportIsActive As Boolean = WorkspaceState.MaxSupportDate >= Date.Now
                 Dim searchOptions As SearchSettings = New SearchSettings With {
                     .Token = searchToken,
                     .SearchUrl = searchUrl,

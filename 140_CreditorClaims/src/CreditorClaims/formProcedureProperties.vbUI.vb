@@ -191,7 +191,7 @@ Namespace CreditorClaims
                     File.Save(GetAttacedFilesPath)
                     result.Add(File.FileName)
                 Next
-                AMABaseController.Instance.DoSendStatisticToDatamart(DMStatisticSections.AttachFileToMailActionLog, Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.AttachFileToMailActionLog, Nothing)
                 GoogleAnalytics.Instance().SendAction("Свойства процедуры", "Добавить файл", "Добавление файла в Свойствах процедуры")
             End If
             Return JsonConvert.SerializeObject(result)
