@@ -1806,7 +1806,7 @@ Namespace BO
             AppendChildNode(xmlDoc, node, "ogrn", rowsRow.ogrn)
           End If
           If Not rowsRow.IsstatusNull Then
-            AppendChildNode(xmlDoc, node, "status", Common.CS.DataMap.CodeAndDescriptionAttribute.GetDescriptionByCode(CType(rowsRow.status, String), GetType(OBVEVO.UIBase.StatusRequest)))
+            AppendChildNode(xmlDoc, node, "status", Common.CS.DataMap.CodeAndDescriptionAttribute.GetDescriptionByCode(CType(rowsRow.status, String), GetType(StatusRequest)))
           End If
           If Not rowsRow.Isdate_startNull Then
             AppendChildNode(xmlDoc, node, "date_start", rowsRow.date_start.ToString())

@@ -467,7 +467,7 @@ Partial Public Class AssemblyController
 
         Dim questions As Question() = meeting.Questions.MainQuestions
 
-        Dim questionTexts As IEnumerable(Of String) = questions.Select(Function(q) q.Text)
+        Dim questionTexts As IEnumerable(Of String) = questions.Select(Function(q) q.Title)
 
         ' The bankruptcy-initiation procedure matches the restructuring questions. The other two
         ' qualifying procedures match the asset-sale questions.

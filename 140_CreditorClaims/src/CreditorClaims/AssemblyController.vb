@@ -85,7 +85,7 @@ Partial Public Class AssemblyController
         Dim imcomplete As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim essentialQuestions As IEnumerable(Of String) =
-            eEfrsbSetting.Questions.MainQuestions.Select(Function(el) el.Text)
+            eEfrsbSetting.Questions.MainQuestions.Select(Function(el) el.Title)
 
         ' sam_extend uses restructuring questions, and the other two procedure types use
         ' property-sale questions.
