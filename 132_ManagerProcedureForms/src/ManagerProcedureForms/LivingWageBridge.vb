@@ -192,7 +192,7 @@ Namespace ManagerProcedureForms
             End If
             ' When ShowInfoAboutRegionNotInRegionList returns False, the address from DeptorBO is
             ' used instead, with the same fact-region flag.
-            If Not RegionAddressHelper.ShowInfoAboutRegionNotInRegionList(regionName) Then
+            If Not RegionAddressHelper.RegionInListRegion(regionName) Then
                 If deptor.use_fact_region_for_living_wage Then
                     regionName = BO.DeptorBO.GetDeptorAddress(deptor.deptor_id, Nothing, True)
                 Else

@@ -242,7 +242,7 @@ Namespace CreditorClaims
 
             ' When the helper returns False, the region text is replaced by the address from
             ' DeptorBO, fetched with the same flag.
-            If Not OBVEVO.Data.RegionAddressHelper.ShowInfoAboutRegionNotInRegionList(addressText) Then
+            If Not OBVEVO.Data.RegionAddressHelper.RegionInListRegion(addressText) Then
                 If DSDeptor.use_fact_region_for_living_wage Then
                     addressText = OBVEVO.Data.BO.DeptorBO.GetDeptorAddress(DSDeptor.deptor_id, Nothing, True)
                 Else

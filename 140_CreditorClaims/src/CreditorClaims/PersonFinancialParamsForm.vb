@@ -172,7 +172,7 @@ Public Class PersonFinancialParamsForm
 
         ' When the helper returns False for the chosen region string, the full address is used
         ' instead, with the same fact-or-registered choice as above.
-        If Not RegionAddressHelper.ShowInfoAboutRegionNotInRegionList(regionStr) Then
+        If Not RegionAddressHelper.RegionInListRegion(regionStr) Then
             If Not dbtRow.use_fact_region_for_living_wage Then
                 regionStr = BO.DeptorBO.GetDeptorAddress(dbtRow.deptor_id, Nothing, False)
             Else

@@ -28,5 +28,10 @@ namespace OBVEVO.Domain.CreditorMeetings.Initiator
         /// </summary>
         [JsonProperty(PropertyName = "sex", DefaultValueHandling = DefaultValueHandling.IgnoreAndPopulate, NullValueHandling = NullValueHandling.Ignore)]
         public bool? Sex { get; set; }
+        /// <summary>
+        /// A creditor (person or company) started the meeting; not part of the JSON.
+        /// </summary>
+        [JsonIgnore]
+        public bool IsCreditor => InitiatorType == InitiatorType.CreditorPerson || InitiatorType == InitiatorType.CreditorCompany;
     }
 }
