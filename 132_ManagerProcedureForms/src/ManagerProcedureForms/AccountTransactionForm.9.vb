@@ -395,7 +395,7 @@ Partial Public Class AccountTransactionForm
 #Region "Mortgaged Property list"
     Private Sub OnMortgagedPropertyCheckChanged(sender As Object, e As EventArgs) Handles cbMortgagedProperty.CheckedChanged
         linkMortgagedProperty.Enabled = cbMortgagedProperty.Checked
-        SyncClaimRows(PropertyKind.MortgageProperty)
+        SyncClaimRows(PropertyKind.MortgagedProperty)
     End Sub
 
     Private Sub OpenCollateralSelection(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles linkMortgagedProperty.LinkClicked
@@ -482,6 +482,13 @@ Partial Public Class AccountTransactionForm
         Public Property IsEmpty As Boolean
 
         Public Property DebtorAccount As DeptorAccountDS.DeptorAccountRow
+
+        ''' <summary>The account's id; Guid.Empty for the empty entry.</summary>
+        Public ReadOnly Property Id As Guid
+            Get
+                Return If(DebtorAccount Is Nothing, Guid.Empty, DebtorAccount.deptor_account_id)
+            End Get
+        End Property
 
         Public Sub New(account As DeptorAccountDS.DeptorAccountRow, Optional emptyItem As Boolean = False)
             Me.DebtorAccount = account

@@ -402,7 +402,7 @@ Partial Public Class AccountTransactionForm
     Private Sub OnMortgagedPropertyChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbMortgagedProperty.CheckedChanged
         ' The property link is usable only while the box is checked.
         linkMortgagedProperty.Enabled = cbMortgagedProperty.Checked
-        UpdateClaimRows(AccountKind.DisableAll)
+        UpdateClaimRows(AccountKind.MortgagedProperty)
     End Sub
 
     Private Sub OnSelectCollateralClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkMortgagedProperty.LinkClicked
@@ -515,6 +515,12 @@ Partial Public Class AccountTransactionForm
             Set(value As DeptorAccountDS.DeptorAccountRow)
                 _debtorAccount = value
             End Set
+        End Property
+        ''' <summary>The account's id; Guid.Empty for the empty item.</summary>
+        Public ReadOnly Property Item2 As Guid
+            Get
+                Return If(_debtorAccount Is Nothing, Guid.Empty, _debtorAccount.deptor_account_id)
+            End Get
         End Property
 #End Region
 
