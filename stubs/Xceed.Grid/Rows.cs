@@ -232,12 +232,14 @@ namespace Xceed.Grid
         }
     }
 
-    /// <summary>A cell row that holds values.</summary>
-    public abstract class ValueRow : CellRow
+    /// <summary>A cell row that holds values: on its own (a footer or totals row), its cells keep what is set.</summary>
+    public class ValueRow : CellRow
     {
-        protected ValueRow() { }
+        public ValueRow() { }
 
         protected ValueRow(ValueRow template) : base(template) { }
+
+        protected override Cell CreateCell(Column parentColumn) => new DataCell(parentColumn);
     }
 
     /// <summary>

@@ -33,9 +33,9 @@ Partial Public Class ItemEditForm
         If cbItemSold.Checked Then
             _accountData = BO.AccountTransactionBO.GetRecordForItemId(ItemListRow.item_id, Nothing)
         End If
-        ItemSold1.S(ItemListRow, _accountData, GetManProcRow.procedure_id)
+        ItemSold1.LoadSoldItem(ItemListRow, _accountData, GetManProcRow.procedure_id)
 
-        ItemOwnedbyMortgagee.G(ItemListRow)
+        ItemOwnedbyMortgagee.LoadFromRow(ItemListRow)
         cbExclude.Checked = DBCommon.BoolDBValue(ItemListRow, "item_exclude")
         cbItemDeposit.Checked = DBCommon.BoolDBValue(ItemListRow, "item_deposit")
         txtComment.Text = DBCommon.StringDBValue(ItemListRow, "comment", DBCommon.DBTypeEnum.String)
@@ -247,10 +247,10 @@ Partial Public Class ItemEditForm
 
         ' The sub-controls add their own checks to the same context, so Validated covers them too.
         If (ItemSold1.Visible) Then
-            ItemSold1.S(validate)
+            ItemSold1.ValidateSoldFields(validate)
         End If
         If (ItemOwnedbyMortgagee.Visible) Then
-            ItemOwnedbyMortgagee.G(validate)
+            ItemOwnedbyMortgagee.ValidatePrice(validate)
         End If
 
         If (panelRealEstate.Visible) Then
@@ -518,7 +518,7 @@ Partial Public Class ItemEditForm
                 ' Reloads what is left after the delete, so ItemSold1 and the next pass of this
                 ' check see the current set of records.
                 _accountData = BO.AccountTransactionBO.GetRecordForItemId(Me.ItemListRow.item_id, Nothing)
-                ItemSold1.S(Me.ItemListRow, _accountData, GetManProcRow.procedure_id)
+                ItemSold1.LoadSoldItem(Me.ItemListRow, _accountData, GetManProcRow.procedure_id)
                 ' Clears any pending dialog result so the form stays open after the deletion
                 ' prompt.
                 Me.DialogResult = DialogResult.None

@@ -161,7 +161,7 @@ Partial Public Class ItemEditForm
             ' hidden.
             RefreshExpenseLink()
         Catch ex As Exception
-            ShowErrorBox(ex)
+            Alert.ShowErrorBox(ex)
             Close()
         End Try
     End Sub
