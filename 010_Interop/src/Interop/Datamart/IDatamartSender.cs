@@ -738,6 +738,10 @@ namespace Interop.Datamart
         ANKETA_PACEGE,
         SaveBidData,
         AttachFileToMailActionLog,
-        ManagerPrint
+        ManagerPrint,
+        // apph3: sections the main program sends and no copy of the enum holds
+        OpenDependentsFromTransaction = 9301,
+        dmssEditCourtBankKU = 9302,
+        dmssEditCourtBankFU = 9303
     }
 }
