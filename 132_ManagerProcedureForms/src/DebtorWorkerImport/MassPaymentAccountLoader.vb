@@ -229,7 +229,7 @@ Namespace DebtorWorkerImport
                                                                      bridge, dsDeptorAccount,
                                                                      manprocID, debtorId,
                                                                      WorkspaceState.CurrentUser.Id, False, False, False)
-            frm.FormSettings = New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount.FormFormDebtorAccountSetting(GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount.FormSettingFlag.AllFlags)
+            frm.FormSettings = New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount.FormFormDebtorAccountSetting(GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount.FormSettingFlag.IsBlockPurpiseSelectionAll)
 
             ' NewRow only creates a row with the table's schema. The row is not added to the table
             ' and serves only as a template for the form's account.

@@ -167,7 +167,7 @@ Public Class KommersantMessageBridge
             debtorDeclensionId = If(deptor.Isdeclension_idNull(), Guid.Empty, deptor.declension_id)
         End If
 
-        Return New SubmitionMessageInfo With {
+        Return New GARTARO.Documents.Domain.SubmitionMessageInfo With {
             .CloseDate = publicationDate,
             .CorrespondenceAddres = managerCorAddress,
             .CourtDate = courtDate,

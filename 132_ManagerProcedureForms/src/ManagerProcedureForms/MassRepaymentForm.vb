@@ -155,7 +155,7 @@ Namespace ManagerProcedureForms
                 If DateTime.Compare(model.RepaymentDate.Date, DateTime.Now.Date) <> 0 Then
                     GetController.DoSendStatisticToDatamart(DMStatisticSections.MassRepaymentChangeDate, Nothing)
                 End If
-                If model.CreatingOutcomeType = MassPaymentCreatingOutcomeType.CreateIncomeOrder Then
+                If model.CreatingOutcomeType = MassPaymentCreatingOutcomeType.Confirmed Then
                     GetController.DoSendStatisticToDatamart(DMStatisticSections.SaveMassRepaymentWithConfirmedOutcomes, Nothing)
                 End If
                 SendGoogleAnalitics("Принять решение о погашении")
