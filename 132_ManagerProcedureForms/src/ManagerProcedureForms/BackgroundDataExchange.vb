@@ -542,7 +542,7 @@ Namespace ManagerProcedureForms
 
             Dim startInfo = New ProcessStartInfo()
 
-            Dim appDirectory As String = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)
+            Dim appDirectory As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
 
             Dim consolePath As String = System.IO.Path.Combine(appDirectory, "DataTransfer_Console.exe")
 

@@ -636,7 +636,7 @@ Namespace ManagerProcedureForms
 
             Dim selectedPath As String = String.Empty
             Try
-                Me.Invoke(New Action(Sub()
+                Me.Invoke(New System.Action(Sub()
                                          If (args.FormName = "OpenFolderDialog") Then
                                              Dim dialog As New FolderBrowserDialogEx()
                                              dialog.ShowEditbox = True

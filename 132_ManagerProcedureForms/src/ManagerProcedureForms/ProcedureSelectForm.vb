@@ -722,9 +722,9 @@ Partial Public Class ProcedureSelectForm
 
         If Not String.IsNullOrEmpty(args.Data) Then
             ' The page gets the JSON list on success and an empty string on failure.
-            InvokeScript(Me.WebBrowser, "window.externalObj.success", args.CallbackId, args.Data)
+            Me.WebBrowser.InvokeScript("window.externalObj.success", args.CallbackId, args.Data)
         Else
-            InvokeScript(Me.WebBrowser, "window.externalObj.fail", args.CallbackId, args.Data)
+            Me.WebBrowser.InvokeScript("window.externalObj.fail", args.CallbackId, args.Data)
         End If
 
         SyncLock f_callstack_lock_object
@@ -868,7 +868,7 @@ Partial Public Class ProcedureSelectForm
                 ' another manager with procedures also blocks the case.
                 Dim existingDeptor As DeptorDS = DeptorBO.GetByNameAndInn(procedure.DebtorName, procedure.Inn)
                 If existingDeptor.Deptor.Any() Then
-                    For Each deptor In existingDeptor.Deptor
+                    For Each deptor As DeptorDS.DeptorRow In existingDeptor.Deptor
                         Dim deptorProcedures =
                                 ManagerProcedureBO.GetByDeptorId(deptor.deptor_id, True)
 
@@ -945,7 +945,7 @@ Partial Public Class ProcedureSelectForm
             resultCourt.Debtor.LeaderFirstName = Nothing
             resultCourt.Debtor.LeaderMiddleName = Nothing
             resultCourt.Debtor.LeaderFullName = Nothing
-            resultCourt.Debtor.LeaderType = DebtorLeaderType.None
+            resultCourt.Debtor.LeaderType = Nothing
             resultCourt.Debtor.LastName = Nothing
             resultCourt.Debtor.FirstName = Nothing
             resultCourt.Debtor.MiddleName = Nothing

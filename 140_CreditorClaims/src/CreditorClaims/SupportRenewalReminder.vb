@@ -46,7 +46,7 @@ Public Class SupportRenewalReminder
         remind.Histories = TaskHistoryHelper.CreateHistoryItem(WorkspaceState.CurrentUser)
         remind.AuthorID = WorkspaceState.CurrentUser.Id
         remind.AssigneeId = WorkspaceState.CurrentUser.Id
-        remind.TaskStatus = GARTARO.Domain.TaskStatus.Created
+        remind.TaskStatus = OBVEVO.Domain.Appointments.TaskStatuses.Todo
 
         AppointmentBO.CreateAppointment(remind, Nothing)
     End Sub
