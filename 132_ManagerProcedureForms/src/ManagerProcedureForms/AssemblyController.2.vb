@@ -26,7 +26,7 @@ Namespace ManagerProcedureForms
             _log.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - начали установку собрания как текущего")
             ' This makes the meeting the current one. The vote and notification member methods
             ' below read AssemblyID from this cache.
-            CurrentState.CreateAssemblySourceCache(New AssemblyAdapter(New Guid(sonDoc)))
+            CurrentState.SetAssemblyAdapter(New AssemblyAdapter(New Guid(sonDoc)))
             _log.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - закончили установку собрания как текущего")
             _log.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - начали назначение CurrentState")
             Dim asc = CurrentState.AssemblySourceCache

@@ -290,9 +290,9 @@ Partial Public Class AssemblyController
 
         ' A JSON "null" gives Nothing here, and GroupBy then throws.
         Dim listPrint = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PrintMemberInfo())(printMembersJson)
-        ' Groups are keyed by the exact MemberType text. Any value other than the two literals
+        ' Groups are keyed by the exact TypeName text. Any value other than the two literals
         ' below is read as a contact ID.
-        Dim groupedList = listPrint.GroupBy(Function(x) x.MemberType)
+        Dim groupedList = listPrint.GroupBy(Function(x) x.TypeName)
 
         If (groupedList IsNot Nothing) Then
             ' The sender is the debtor's short name for both short-name settings, and the full

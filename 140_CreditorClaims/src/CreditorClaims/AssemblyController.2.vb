@@ -28,7 +28,7 @@ Namespace ManagerProcedureForms
             Logger.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - начали установку собрания как текущего")
             ' The cache must be set before anything else. GetVoteMembersJson,
             ' GetGroupVoteMembersJson and GetNotificationMembersJson read AssemblyID from it.
-            CurrentState.SetAssemblySourceCache(New AssemblyAdapter(New Guid(dificationId)))
+            CurrentState.SetAssemblyAdapter(New AssemblyAdapter(New Guid(dificationId)))
             Logger.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - закончили установку собрания как текущего")
             Logger.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - начали назначение CurrentState")
             Dim assembly = CurrentState.AssemblySourceCache

@@ -153,12 +153,12 @@ Namespace ManagerProcedureForms
 		Public Function BuildMeetingParticipants(ProcedureMembers As String) As List(Of ModelMeetingParticipantForMeetingNotification)
 			Dim PrintMembers = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PrintMemberInfo())(ProcedureMembers)
 			' IDs are collected group by group, so the result keeps the grouped order.
-			Dim groupedMembers = PrintMembers.GroupBy(Function(x) x.RoleName)
+			Dim groupedMembers = PrintMembers.GroupBy(Function(x) x.TypeName)
 			Dim managerProcedure = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(DirectCast(Me, MainController).AMAState.ManProcId).ManagerProcedure(0)
 			Dim manager = OBVEVO.Data.BO.ManagerBO.GetById(managerProcedure.manager_id).Manager(0)
 			Dim memberIdList As New List(Of Guid)
 			For Each groupedMember In groupedMembers
-				memberIdList.AddRange(groupedMember.Select(Function(x) x.MemberGroupId))
+				memberIdList.AddRange(groupedMember.Select(Function(x) x.Id))
 			Next
 			Dim fioFromProcedureMember = New List(Of ModelMeetingParticipantForMeetingNotification)
 			For Each memberId In memberIdList
