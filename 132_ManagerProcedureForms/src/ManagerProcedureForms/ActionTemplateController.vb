@@ -354,7 +354,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Private Sub ReloadForProcedure()
             DoCommand("Refresh")
-            DirectCast(Me.AMAState, TemplateFormState).FormActionTemplate.UpdateProcedureTitle()
+            DirectCast(Me.AMAState, TemplateFormState).FormActionTemplate.UpdateProcedureName()
             Me.RunProcedureStateUpdate()
         End Sub
 
@@ -363,10 +363,10 @@ Namespace ManagerProcedureForms
 
             ' Up to 10 procedures are shown as a popup menu at the mouse position. With 11 or
             ' more, the selection dialog is used instead.
-            If frm.ProcedureItems.Count < 11 Then
+            If frm.ActivityItems.Count < 11 Then
                 MenuDialogHelpers.ShowContextMenuAt(BuildProcedureMenu(), frm.FormActionTemplate.toolbarMain, Control.MousePosition)
             Else
-                Dim ams As New ProcedureSelectForm(frm.FormActionTemplate.toolbarMain)
+                Dim ams As New ProcedureListLookupForm(frm.FormActionTemplate.toolbarMain)
                 If ams.ShowDialog(frm.FormActionTemplate) = DialogResult.OK Then
                     Me.SelectProcedure(ams.ProcedureID)
                 End If

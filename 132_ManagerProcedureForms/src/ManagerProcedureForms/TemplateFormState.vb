@@ -25,7 +25,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Public ReadOnly Property CurrentActivityItem As ProcedureItem2
             Get
-                For Each item As ProcedureItem2 In ProcedureItems
+                For Each item As ProcedureItem2 In ActivityItems
                     If item.ProcedureId = ProcedureID Then
                         Return item
                     End If

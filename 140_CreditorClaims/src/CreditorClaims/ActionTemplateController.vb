@@ -331,7 +331,7 @@ Public Class ActionTemplateController
     Private Sub RefreshPanelActions_RefreshView()
         DoCommand("Refresh")
         CType(AMAState, TemplateState2).FormActionTemplate.UpdateProcedureName()
-        RefreshToolbar()
+        AMAState.MainForm.RefreshToolbar()
     End Sub
 
     Private Sub SelectProcedure()
