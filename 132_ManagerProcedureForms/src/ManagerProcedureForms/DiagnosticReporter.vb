@@ -30,7 +30,7 @@ Namespace ManagerProcedureForms
                 _exceptionStackTrace = managerException.StackTrace.ToString
             End If
 
-            mqf()
+            DisableRepeat()
 
         End Sub
 
@@ -42,12 +42,12 @@ Namespace ManagerProcedureForms
             ' The caller passes the details as text, so no diagnostic archive is collected.
             _collectDiagnosticFiles = False
 
-            mqf()
+            DisableRepeat()
 
         End Sub
 
         Protected Overrides Sub DoWork()
-            mqh()
+            StartWorker()
         End Sub
 
         Public Shared Function GetManagerFullName() As String
