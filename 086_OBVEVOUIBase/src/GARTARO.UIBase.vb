@@ -24,6 +24,8 @@ Public Enum ActionTypes
     ''' A task-panel item that runs without first activating its group (132 CommandTask/CommandMenuItem).
     ''' </summary>
     Acces
+    ' apph3: the group type the navigation tasks test for (a group's own command runs only when the action's is disabled)
+    AMAGroup = 9301
 End Enum
 
 Public Interface IController
