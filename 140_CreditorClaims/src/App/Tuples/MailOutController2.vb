@@ -41,8 +41,8 @@ Public Class MailOutController2
         MailOutControllerInstance = Me
         ' The "Ещё" drop-down groups the less frequent actions: forms, inventory printing and
         ' comments.
-        _actionOther = New ActionToolbar("OtherMenu", "Ещё", String.Empty, ActionTypes.Menu, MailActions.MailForms,
-                                         MailActions.PrintInventoryAction, MailActions.AddCommentAction) With {.IsVisibleText = True}
+        _actionOther = New ActionToolbar("OtherMenu", "Ещё", String.Empty, ActionTypes.Menu, New Action() {MailActions.MailForms,
+                                         MailActions.PrintInventoryAction, MailActions.AddCommentAction}) With {.IsVisibleText = True}
         ' Without a current manager, or a manager with no default address, no envelope option is
         ' shown in bold.
         If WorkspaceState.CurrentManagerId = Guid.Empty Then Return
@@ -293,7 +293,7 @@ Public Class MailOutController2
                                                          AMAState.ProcedureID, AMAState.MainForm)
             Dim toPacketRequest = CType(PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection, bridge, Nothing, False), UnionPacketRequestExternal)
             Using requestForm = New UnionPacketRequestForm(toPacketRequest, OBVEVO.WebForms.Helpers.PathHelper.FormsPath, PacketRequestKind.KO)
-                bridge.SetOwner(requestForm)
+                bridge.SetOwnerWindow(requestForm)
                 Dim result = requestForm.ShowDialog(AMAState.MainForm)
                 ' The new form skips the refresh only when its result is None. The legacy form
                 ' below refreshes only on OK.
