@@ -266,7 +266,7 @@ Public Class RequestPackageGenerator
     Private Sub OpenTempHtml(ByVal htmlPath As String)
         Try
             'Не проверяем существование файла AKA TOO SLOW
-            _wordDocument = _wordApplication.Documents.Open(FileName:=htmlPath, ConfirmConversions:=False, ReadOnly:=True, AddToRecentFiles:=False, Revert:=True, Visible:=False, OpenAndRepair:=False, NoEncodingdialog:=True, DocumentDirection:=Word.WdDocumentViewDirection.wdLeftToRight, Format:=Word.WdOpenFormat.wdOpenFormatWebPages)
+            _wordDocument = _wordApplication.Documents.Open(FileName:=htmlPath, ConfirmConversions:=False, ReadOnly:=True, AddToRecentFiles:=False, Revert:=True, Visible:=False, OpenAndRepair:=False, NoEncodingdialog:=True, DocumentDirection:=Word.WdDocumentViewDirection.wdDocumentViewLtr, Format:=Word.WdOpenFormat.wdOpenFormatWebPages)
         Catch ex As Exception
             Progress.ShowMessage(String.Format("Не удалось открыть {0} в Word", Path.GetFileName(htmlPath)))
             _log.Error("Произошла ошибка при открытии html в Word", ex)
