@@ -31,7 +31,7 @@ Public Class RegistryParamsForm
         _arbitID = pArbitID
         _deptorID = pDeptorID
         _procID = pProcReg
-        _mgrProcID = Reports.LongMgrProcID.Create(_procTypeID, _mgrID, _arbitID, _deptorID)
+        _mgrProcID = LongMgrProcID.Create(_procTypeID, _mgrID, _arbitID, _deptorID)
     End Sub
 
 #End Region
@@ -233,7 +233,7 @@ Public Class RegistryParamsForm
     Dim nameExtract As String = If(cbRegistryExtract.Checked, tbCreditorName.Tag.ToString, String.Empty)
     Dim outerRegistryHolder As String = If(cbOldRegistryHolder.Checked, txtOldRegistryHolder.Text, Nothing)
 
-    Dim format As RegistryGenerator.CreditorRegistryFormat = If(cbRegistryExtract.Checked, RegistryGenerator.CreditorRegistryFormat.Extract, RegistryGenerator.CreditorRegistryFormat.Registry)
+    Dim format As RegistryGenerator.CreditorRegistryFormat = If(cbRegistryExtract.Checked, RegistryGenerator.CreditorRegistryFormat.Extract, RegistryGenerator.CreditorRegistryFormat.New)
     Dim _generator As New RegistryGenerator(_mgrProcID, format, Nothing, SelectedDates, outerRegistryHolder, SelectedOption, nameExtract, ProcedureTypeName, Date.MinValue, cbCheckSignCountForPercent.Checked)
     If cbRegistryExtract.Checked Then
       _generator.CreditorName = tbCreditorName.Text
@@ -246,7 +246,7 @@ Public Class RegistryParamsForm
     Dim nameExtract As String = If(cbRegistryExtract.Checked, tbCreditorName.Tag.ToString, String.Empty)
     Dim OuterRegistryHolder As String = If(cbOldRegistryHolder.Checked, txtOldRegistryHolder.Text, Nothing)
 
-    Dim format As OutOfRegistryGenerator.CreditorOutOfRegistryFormat = If(cbRegistryExtract.Checked, OutOfRegistryGenerator.CreditorOutOfRegistryFormat.Extract, OutOfRegistryGenerator.CreditorOutOfRegistryFormat.OutOfRegistry)
+    Dim format As OutOfRegistryGenerator.CreditorOutOfRegistryFormat = If(cbRegistryExtract.Checked, OutOfRegistryGenerator.CreditorOutOfRegistryFormat.Extract, OutOfRegistryGenerator.CreditorOutOfRegistryFormat.New)
     Dim _generator As New OutOfRegistryGenerator(_mgrProcID, format, SelectedDates, OuterRegistryHolder, SelectedOption, nameExtract, ProcedureTypeName, cbCheckSignCountForPercent.Checked)
     If cbRegistryExtract.Checked Then
       _generator.CreditorName = tbCreditorName.Text
