@@ -232,7 +232,7 @@ namespace Xceed.Grid
         }
     }
 
-    /// <summary>A cell row that holds values (footers and totals hold their own).</summary>
+    /// <summary>A cell row that holds values: on its own (a footer or totals row), its cells keep what is set.</summary>
     public class ValueRow : CellRow
     {
         public ValueRow() { }

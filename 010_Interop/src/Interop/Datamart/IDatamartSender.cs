@@ -740,6 +740,10 @@ namespace Interop.Datamart
         AttachFileToMailActionLog,
         ManagerPrint,
         // 032 GARTARO.Data.CS: the payment of the claims secured by a pledged item, confirmed
-        dmsBankruptcyEstateExpensesForSecuringCollateralProperty
+        dmsBankruptcyEstateExpensesForSecuringCollateralProperty,
+        // apph3: sections the main program sends and no copy of the enum holds
+        OpenDependentsFromTransaction = 9301,
+        dmssEditCourtBankKU = 9302,
+        dmssEditCourtBankFU = 9303
     }
 }
