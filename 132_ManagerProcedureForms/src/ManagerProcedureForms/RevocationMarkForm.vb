@@ -74,9 +74,9 @@ Public Class RevocationMarkForm
         End If
 
         If Me.rbWereNotSent.Checked Then
-            r.ReviewSent = OBVEVO.Domain.Registry.ReviewSentStatuses.NoFeedbackWasSent
+            r.ReviewSent = OBVEVO.Domain.Registry.ReviewSentStatuses.WereNotSent
         ElseIf Me.rbFeedbackSent.Checked Then
-            r.ReviewSent = OBVEVO.Domain.Registry.ReviewSentStatuses.FeedbackHasBeenSent
+            r.ReviewSent = OBVEVO.Domain.Registry.ReviewSentStatuses.FeedbackSent
         Else
             r.ReviewSent = OBVEVO.Domain.Registry.ReviewSentStatuses.AnObjectionHasBeenSent
         End If
@@ -160,9 +160,9 @@ Public Class RevocationMarkForm
     ''' </summary>
     Private Sub InitializeForm()
         Select Case Register.ReviewSent
-            Case OBVEVO.Domain.Registry.ReviewSentStatuses.NoFeedbackWasSent
+            Case OBVEVO.Domain.Registry.ReviewSentStatuses.WereNotSent
                 Me.rbWereNotSent.Checked = True
-            Case OBVEVO.Domain.Registry.ReviewSentStatuses.FeedbackHasBeenSent
+            Case OBVEVO.Domain.Registry.ReviewSentStatuses.FeedbackSent
                 Me.rbFeedbackSent.Checked = True
             Case OBVEVO.Domain.Registry.ReviewSentStatuses.AnObjectionHasBeenSent
                 Me.rbAnObjectionHasBeenSent.Checked = True

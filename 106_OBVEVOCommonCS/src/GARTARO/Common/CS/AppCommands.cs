@@ -7,7 +7,7 @@ namespace GARTARO.Common.CS
     /// roles and templates. The returned strings are the identifiers, so renaming a property is
     /// harmless but changing a returned value breaks any lookup keyed on the old string.
     /// </summary>
-    public sealed class AppCommands
+    public sealed partial class AppCommands
     {
         /// <summary>
         /// Despite the class name, these commands use the generic "Common...Command" names, so they
