@@ -95,7 +95,7 @@ Namespace ManagerProcedureForms
             ' appears and no extract is requested.
             WorkspaceState.InitializeLicense()
             If WorkspaceState.MaxSupportDate < Date.Now Then
-                Dim supportForm As New InactiveSupportForm() With {.StartPosition = FormStartPosition.CenterParent}
+                Dim supportForm As New SupportActivationForm() With {.StartPosition = FormStartPosition.CenterParent}
                 supportForm.ShowDialog(Nothing)
                 Return
             End If

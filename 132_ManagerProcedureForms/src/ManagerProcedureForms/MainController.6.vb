@@ -175,7 +175,7 @@ Partial Public Class MainController
     End Sub
 
     Private Sub ShowUpdateNotAvailableForm()
-        Dim fuw As New InactiveSupportForm()
+        Dim fuw As New SupportActivationForm()
         fuw.ShowDialog()
     End Sub
 

@@ -390,11 +390,11 @@ Partial Public Class MainController
         ' inactive support form, and no statistic is sent.
         If Not Launcher.Host.IsTrial Then
             Alert.Info(AMAState.MainForm, "Внимание! Обновление нормативной базы прекращено в сентябре 2024 года.")
-            Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
+            Me.DoSendStatisticToDatamart(DMStatisticSections.NormativeDataClick, Nothing)
             HelpSystem.ShowHelp(1001)
 
         Else
-            Dim formNormativeBase = New InactiveSupportForm
+            Dim formNormativeBase = New SupportActivationForm
             Using formNormativeBase
                 formNormativeBase.Text = "Помощник арбитражного управляющего — Нормативная база"
                 formNormativeBase.StartPosition = FormStartPosition.CenterParent
@@ -455,11 +455,11 @@ Partial Public Class MainController
 
     Public Sub ShowNormativeBaseOrHelp()
         If Not Launcher.Host.IsTrial Then
-            Me.DoSendStatisticToDatamart(DMStatisticSections.sNormativeBase, Nothing)
+            Me.DoSendStatisticToDatamart(DMStatisticSections.NormativeDataClick, Nothing)
             HelpSystem.ShowHelp(HelpNavigator.TableOfContents)
 
         Else
-            Dim formNormativeBase = New InactiveSupportForm
+            Dim formNormativeBase = New SupportActivationForm
             Using formNormativeBase
                 formNormativeBase.Text = "Помощник арбитражного управляющего — Нормативная база"
                 formNormativeBase.StartPosition = FormStartPosition.CenterParent

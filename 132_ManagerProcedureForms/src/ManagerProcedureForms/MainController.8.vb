@@ -42,7 +42,7 @@ Partial Public Class MainController
     Public Sub SendArchiveToBank()
         ' With expired support, only a notice is shown. No archive is sent and no refresh follows.
         If CreditorClaims.WorkspaceState.MaxSupportDate < Date.Now Then
-            Using form As New InactiveSupportForm()
+            Using form As New SupportActivationForm()
                 form.ShowDialog(AMAState.MainForm)
             End Using
 

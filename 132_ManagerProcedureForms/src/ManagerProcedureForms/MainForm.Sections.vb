@@ -717,7 +717,7 @@ Partial Public Class MainController
             ' Any one of these three license states stops the launch and shows the
             ' inactive-support form instead.
             If Launcher.Host.IsSupportExpired OrElse Launcher.Host.IsTrial OrElse Launcher.Host.IsExpired Then
-                Dim supportForm As New InactiveSupportForm()
+                Dim supportForm As New SupportActivationForm()
                 supportForm.ShowDialog(mainForm)
                 Exit Sub
             End If

@@ -499,7 +499,7 @@ Public Class ReportPreviewBridge
     End Function
 
     Public Sub ShowInactiveSupportWarning(owner As IWin32Window) Implements GARTARO.MassReport.Interfaces.IReportPreviewBridge.ShowInactiveSupportWarning
-        Dim form = New InactiveSupportForm()
+        Dim form = New SupportActivationForm()
         form.ShowDialog(owner)
     End Sub
 

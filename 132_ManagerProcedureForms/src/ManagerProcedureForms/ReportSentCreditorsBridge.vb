@@ -82,7 +82,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Sub ShowInactiveSupportWarning(owner As System.Windows.Forms.IWin32Window) Implements GARTARO.MassReport.Interfaces.ReportSentCreditors.IReportSentCreditortsBridge.ShowInactiveSupportWarning
-            Dim warningForm As New InactiveSupportForm
+            Dim warningForm As New SupportActivationForm
             warningForm.ShowDialog(owner)
         End Sub
 

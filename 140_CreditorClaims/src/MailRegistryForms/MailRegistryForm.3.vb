@@ -624,13 +624,13 @@ Namespace MailRegistryForms
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
                                                                                              Interop.Datamart.DMStatisticSections.
-                                                                                                 PremiumOrderedLetter)
+                                                                                                 FormMailRegistrySaveMailTypePremiumOrderLetter)
                     Case PostalMailHelper.MailCategory.SimpleParcel
                         ' [UsageStatisticTracker] Simple parcel created/modified
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,
                                                                                              _manprocId,
                                                                                              Interop.Datamart.DMStatisticSections.
-                                                                                                 SimpleParcel)
+                                                                                                 FormMailRegistrySaveMailTypeSimpleParcel)
                     Case PostalMailHelper.MailCategory.OrderedParcel
                         ' [UsageStatisticTracker] Ordered parcel created/modified
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(OBVEVO.Data.DB.g_Connection,

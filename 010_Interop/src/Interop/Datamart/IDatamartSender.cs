@@ -738,6 +738,11 @@ namespace Interop.Datamart
         ANKETA_PACEGE,
         SaveBidData,
         AttachFileToMailActionLog,
-        ManagerPrint
+        ManagerPrint,
+        // apph4: the report statuses the report preview sends (ReportPreviewBridge)
+        РазделМайПроцедура_Отчеты_Утвердить_Один = 4401,
+        РазделМайПроцедура_Отчеты_ОтправкаКредиторам = 4402,
+        РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один = 4403,
+        РазделМайПроцедура_Отчеты_передан_АУ = 4404
     }
 }
