@@ -347,10 +347,10 @@ Public Class PacketRequestBridge
         Return New DeliveryDetails() With {
             .FILE_NAME = fileName & ".pdf",
             .ADDRESSLINE_TO = RemovePostIndex(receiver.OrgInfo.Address),
-            .RECIPIENT_TYPE = If(receiver.OrgInfo.IsPerson, RecipientType.F, RecipientType.U),
+            .RECIPIENT_TYPE = If(receiver.OrgInfo.IsPerson, RecipientType.Individual, RecipientType.LegalEntity),
             .RECIPIENT = receiver.OrgInfo.Title,
             .LETTER_REG_NUMBER = mailOutNumber,
-            .MAILCATEGORY = MailCategory.S,
+            .MAILCATEGORY = MailCategory.Standard,
             .ADDRESSLINE_RETURN = returnAddress,
             .SNILS = Nothing,
             .INN = receiver.OrgInfo.INN,
@@ -922,7 +922,7 @@ Public Class PacketRequestBridge
         Dim mailOutCreator = New MailOutCreator(Nothing, _manProcId)
         Dim ownerForm As Form = TryCast(_owner, Form)
         If ownerForm IsNot Nothing Then
-            ownerForm.Invoke(New Action(Sub() mailOutCreator.CreateMailOutRecords(mailOutList, True)))
+            ownerForm.Invoke(New System.Action(Sub() mailOutCreator.CreateMailOutRecords(mailOutList, True)))
         Else
             mailOutCreator.CreateMailOutRecords(mailOutList, True)
         End If
@@ -934,7 +934,7 @@ Public Class PacketRequestBridge
     ''' </summary>
     Public Function GetLastMailOutInfo() As LastMailOutInfo Implements IPacketRequestBridge.GetLastMailOutInfo
         Try
-            Dim timeProvider As ITimeProvider = New SimpleTimeProvider()
+            Dim timeProvider As OBVEVO.Common.CS.ITimeProvider = New OBVEVO.Common.CS.SimpleTimeProvider()
             Dim lastMailOutInfo = New LastMailOutInfo With {
                 .LastNumber = MailOutBO.GetNextMailNumberSimply(_manProcId) - 1,
                 .MailCount = MailOutBO.GetCountMail(_manProcId),
@@ -1258,7 +1258,7 @@ Public Class PacketRequestBridge
     Public Sub CreateRpssMails(mailOuts As MailOutInfo(), manager As OBVEVO.Domain.PacketRequest.ManagerInfo) Implements IPacketRequestBridge.CreateRpssMails
         Dim ownerForm As Form = TryCast(_owner, Form)
         If ownerForm IsNot Nothing Then
-            ownerForm.Invoke(New Action(Sub()
+            ownerForm.Invoke(New System.Action(Sub()
                                             Using logForm = New FormLogProcess
                                                 logForm.Text = "Отправка писем с помощью API Почты России"
 
