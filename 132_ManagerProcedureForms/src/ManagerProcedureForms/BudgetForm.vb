@@ -235,14 +235,14 @@ Partial Public Class BudgetForm
 
         ToolBarHelper.SetUpToolBar( _
             Me.toolBarBudget, _
-            Me.m_Controller.m_DataSet, _
+            Me.m_Controller.EditActions, _
             Me, _
             New IconList().GetType())
 
 
         ToolBarHelper.SetUpToolBar( _
             Me.rightToolBarBudget, _
-            Me.m_Controller.m_DataSetRightToolBar, _
+            Me.m_Controller.ViewActions, _
             Me, _
             New IconList().GetType())
 
@@ -576,18 +576,18 @@ Partial Public Class BudgetForm
             Select Case Item._expense
 
                 Case BudgetItemExpense.Income
-                    realExpense = Me.m_Controller.BudgetFact(BudgetItemExpense.Income, settingsRow.category_id)
+                    realExpense = Me.m_Controller.CalcExpenseTotal(BudgetItemExpense.Income, settingsRow.category_id)
                     ' Fact and plan amounts are shown as absolute values. For example, -1500
                     ' becomes 1500.
                     realExpense = CInt(IIf(realExpense < 0, -1, 1)) * realExpense
-                    totalExpense = Me.m_Controller.BudgetPlan(settingsRow.category_name, BudgetItemExpense.Income, settingsRow.category_id)
+                    totalExpense = Me.m_Controller.CalcExpenseByCategory(settingsRow.category_name, BudgetItemExpense.Income, settingsRow.category_id)
                     totalExpense = CInt(IIf(totalExpense < 0, -1, 1)) * totalExpense
 
                 Case BudgetItemExpense.Outcome
                     ' An expense category's plan is the sum of both BudgetPlan results.
-                    totalExpense = Me.m_Controller.BudgetPlan(settingsRow.category_name, BudgetItemExpense.Outcome, settingsRow.category_id) + Me.m_Controller.BudgetPlan(settingsRow.category_name)
+                    totalExpense = Me.m_Controller.CalcExpenseByCategory(settingsRow.category_name, BudgetItemExpense.Outcome, settingsRow.category_id) + Me.m_Controller.CalcClaimsTotal(settingsRow.category_name)
                     totalExpense = CInt(IIf(totalExpense < 0, -1, 1)) * totalExpense
-                    realExpense = Me.m_Controller.BudgetFact(BudgetItemExpense.Outcome, settingsRow.category_id)
+                    realExpense = Me.m_Controller.CalcExpenseTotal(BudgetItemExpense.Outcome, settingsRow.category_id)
                     realExpense = CInt(IIf(realExpense < 0, -1, 1)) * realExpense
 
             End Select
