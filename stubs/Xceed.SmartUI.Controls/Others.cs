@@ -172,9 +172,12 @@ namespace Xceed.SmartUI.Controls.ExplorerTaskPane
                         task.Bounds = new Rectangle(area.X + 12, y, area.Width - 12, taskSize.Height);
                         y += taskSize.Height + 1;
                     }
-                y += 6;
+                y += GroupSpacing;
             }
         }
+
+        /// <summary>Space between the groups.</summary>
+        public int GroupSpacing { get; set; } = 6;
 
         /// <summary>Space at the left and right of the groups.</summary>
         public int MarginWidth { get; set; } = 4;

@@ -10,5 +10,8 @@ namespace Xceed.SmartUI
             if (layout) InvalidateItemLayout();
             Refresh();
         }
+
+        /// <summary>The item under a point of the control (a group's task included), or null.</summary>
+        public SmartItem GetItemAtPoint(System.Drawing.Point point) => ItemAt(point);
     }
 }

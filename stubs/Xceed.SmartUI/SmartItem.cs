@@ -197,6 +197,12 @@ namespace Xceed.SmartUI
             }
         }
 
+        /// <summary>Back to the control's colour.</summary>
+        public void ResetForeColor()
+        {
+            ForeColor = Color.Empty;
+        }
+
         public Color BackColor
         {
             get => backColor;
