@@ -15,6 +15,8 @@ namespace GARTARO.PacketRequest.Data.Interfaces
     public interface IManagerDAO<T>
     {
         T GetManagerById(Guid id);
+        /// <summary>The manager the procedure is assigned to.</summary>
+        T GetManagerByManProcId(Guid id);
         void UpdateApiInfo(T manager);
     }
 

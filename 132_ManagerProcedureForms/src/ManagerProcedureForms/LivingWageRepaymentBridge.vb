@@ -144,7 +144,7 @@ Public Class LivingWageRepaymentBridge
 	''' Получение параметров преамбулы.
 	''' </summary>
 	Public Function GetPreambleParams(manProcId As Guid, managerId As Guid, debtorId As Guid) As PreambleParams Implements IMassiveRepaymentBridge.GetPreambleParams
-		Dim dao As IPacketRequestDAO(Of DebtorInfo, ManagerInfo, ManagerProcedureInfo) =
+		Dim dao As IPacketRequestDAO(Of OBVEVO.Domain.PacketRequest.DebtorInfo, ManagerInfo, ManagerProcedureInfo) =
 				PacketRequestFactory.DataFactory.GetPacketRequestDAO(DB.g_Connection)
 
 		Dim managerProcedure As ManagerProcedureInfo =
@@ -157,7 +157,7 @@ Public Class LivingWageRepaymentBridge
 				   dao.GetManagerById(managerId))
 
 		'Получаем информацию о должнике:
-		Dim debtor As DebtorInfo = Nothing
+		Dim debtor As OBVEVO.Domain.PacketRequest.DebtorInfo = Nothing
 
 		debtor = dao.GetDebtorById(debtorId)
 

@@ -546,7 +546,7 @@ Namespace OBVEVO
                             Catch ex As Exception
                                 Throw New ApplicationException("Ошибка при открытии подключения к базе данных.", ex)
                             End Try
-                            Dim fileStorageBO = New FileStorageBO(conn)
+                            Dim fileStorageBO = New GARTARO.Data.CS.FileStorage.BO.FileStorageBO(conn)
                             Try
                                 folderPath = fileStorageBO.GetAuctionFolder(AMAState.ManProcId, Nothing)
                             Catch ex As Exception
