@@ -22,10 +22,12 @@ Public Class MailOutState
         End Get
     End Property
     ''' <summary>
-    ''' Write-only, so the cache is filled only from outside. ClearDataSource sets it back to
-    ''' Nothing.
+    ''' The cache is filled only from outside. ClearDataSource sets it back to Nothing.
     ''' </summary>
-    Public WriteOnly Property DS_MailOut As MailOutDS
+    Public Property DS_MailOut As MailOutDS
+        Get
+            Return _ds_mailout
+        End Get
         Set(value As MailOutDS)
             _ds_mailout = value
         End Set

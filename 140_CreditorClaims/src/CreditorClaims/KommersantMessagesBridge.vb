@@ -182,7 +182,7 @@ Namespace CreditorClaims
             End If
 
 
-            Return New SubmitionMessageInfo() With {
+            Return New GARTARO.Documents.Domain.SubmitionMessageInfo() With {
                 .CloseDate = CloseDate,
                 .CorrespondenceAddres = ManCorrespondenceAddress,
                 .CourtDate = NextCourtSessionDate,
