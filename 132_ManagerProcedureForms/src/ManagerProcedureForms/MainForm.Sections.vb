@@ -396,15 +396,15 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailOutSection"
         m_Inst = New Global.Exchange.MailOutController(View)
         AMAState.MailOutSectionKey = "MailOutSection"
-        AMAState.ContentView = New Global.b.MailOutContentView()
+        AMAState.ContentView = New Global.MailViews.MailOutContentView()
         LoadContentView()
     End Sub
 
     Public Sub ShowMailRegistrySection()
         AMAState.CurrentSection = "MailRegistrySection"
-        m_Inst = New Global.Assembly.Views.MailRegistryController(View)
+        m_Inst = New Global.Collections.MailRegistryController(View)
         AMAState.MailOutSectionKey = "MailRegistrySection"
-        AMAState.ContentView = New Global.b.MailRegistryContentView()
+        AMAState.ContentView = New Global.MailViews.MailRegistryContentView()
         LoadContentView()
     End Sub
 
@@ -412,7 +412,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailAgreementSection"
         m_Inst = New MailAgreementController(View)
         AMAState.MailOutSectionKey = "MailAgreementSection"
-        AMAState.ContentView = New Global.b.MailAgreementContentView()
+        AMAState.ContentView = New Global.MailViews.MailAgreementContentView()
         LoadContentView()
     End Sub
 
