@@ -19,11 +19,11 @@ Public Class PauProfileUpdater
 
     Public Sub New()
         _log = log4net.LogManager.GetLogger(Me.GetType())
-        intPeriod = 86400
+        _repeatSeconds = 86400
     End Sub
 
     Protected Overrides Sub DoWork()
-        RunWorker()
+        StartWorker()
     End Sub
 
     Private Sub UpdatePauProfile()
