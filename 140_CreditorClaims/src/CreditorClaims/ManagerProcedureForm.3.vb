@@ -8,7 +8,7 @@ Namespace ManagerProcedureForms
 Partial Public Class ManagerProcedureForm
     Inherits System.Windows.Forms.Form
 
-    Private LastAction As ProcedureChange = ProcedureChange.None
+    Public LastAction As ProcedureChange = ProcedureChange.None
     Private CopyPhotos As Boolean = True
     ''' <summary>
     ''' Guid.Empty marks an id that has not been assigned yet; the same holds for the ids below and
