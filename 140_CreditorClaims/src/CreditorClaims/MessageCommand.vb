@@ -129,8 +129,8 @@ Namespace CreditorClaims
         End Sub
         Private Overloads Sub Executed(ByVal news As OBVEVO.Data.NewsDS.NewsRow)
 
-            Dim cd As New NewsDialog
-            cd.D(news)
+            Dim cd As New NewsForm
+            cd.ShowNews(news)
             cd.ShowDialog()
 
         End Sub

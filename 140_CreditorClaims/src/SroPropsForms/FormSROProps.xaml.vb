@@ -69,7 +69,7 @@ Public Class SroPropsForm
                            Else
                                ' The continuation runs on a pool thread, so DialogResult and Close
                                ' are marshalled to the UI thread.
-                               Invoke(New NewsDialog.VoidCallback(Sub()
+                               Invoke(New CreditorClaims.ManagerSearchBridge.VoidCallback(Sub()
                                                                       DialogResult = DialogResult.OK
                                                                       Close()
                                                                   End Sub))
@@ -96,7 +96,7 @@ Public Class SroPropsForm
                 Dim result As String = Nothing
                 Dim addressModel As OBVEVO.Domain.Address.AddressModel = Nothing
 
-                Invoke(New NewsDialog.VoidCallback(Sub()
+                Invoke(New CreditorClaims.ManagerSearchBridge.VoidCallback(Sub()
                                                        Dim addressJson = json
                                                        ' An empty argument is replaced with an empty
                                                        ' serialized AddressModel, so the address form
@@ -162,7 +162,7 @@ Public Class SroPropsForm
                     End With
                 End If
 
-                Invoke(New NewsDialog.VoidCallback(Sub()
+                Invoke(New CreditorClaims.ManagerSearchBridge.VoidCallback(Sub()
                                                        GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.ShowPrintPreview(Me, envelopes)
                                                    End Sub))
 
@@ -357,7 +357,7 @@ Public Class SroPropsForm
                              Dim confirmed As Boolean
                              ' Alert must run on the UI thread, and its Yes/No answer is passed to
                              ' the page as a Boolean.
-                             Me.Invoke(New NewsDialog.VoidCallback(Sub() confirmed = Alert.YesNo(Me, "Заменить информацию о СРО?")))
+                             Me.Invoke(New CreditorClaims.ManagerSearchBridge.VoidCallback(Sub() confirmed = Alert.YesNo(Me, "Заменить информацию о СРО?")))
                              Return confirmed
                          End Function)
 
