@@ -88,7 +88,7 @@ Namespace CreditorClaims
                 ' on top of its own remainder.
                 If accountRecord.account_group = AccountingGroupsEnum.Mortgage Then
                     currentSum +=
-                        AccountGroupInfoHelper.GetBalanceSumByType(_manproc_id, AccountTypeEnum.Pledge)
+                        AccountGroupInfoHelper.GetBalanceSumByType(_manproc_id, AccountTypeEnum.Mortgage)
                 End If
 
                 If CheckDeptorAccountGroup(accountRecord) Then
@@ -209,7 +209,7 @@ Namespace CreditorClaims
                 Dim isOnlySystemTransaction As Boolean = True
                 For Each transactionRecord As AccountDS.AccountTransactionRow In at_ds.AccountTransaction
                     Dim is_system_transaction As Boolean =
-                        (transactionRecord.transaction_type = TransactionTypesEnum.System)
+                        (transactionRecord.transaction_type = AccountTransactionBO.AccountTransactionTypes.Initial)
                     If Not is_system_transaction Then
                         isOnlySystemTransaction = False
                         Exit For
