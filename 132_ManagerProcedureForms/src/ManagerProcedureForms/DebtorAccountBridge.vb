@@ -51,7 +51,7 @@ Namespace ManagerProcedureForms
                 Dim mpRow = (BO.ManagerProcedureBO.GetByManProcId(ManProcID).ManagerProcedure.FirstOrDefault)
                 ' Physical-person procedures are Bankrupt, AssetRealization and Restrictive. A
                 ' missing procedure row makes mpRow Nothing and this line throws.
-                _procedureIsPhysical = (ProcedureType.Bankrupt.GetGuid() = mpRow.procedure_id OrElse ProcedureType.AssetRealization.GetGuid() = mpRow.procedure_id OrElse ProcedureType.Restrictive.GetGuid() = mpRow.procedure_id)
+                _procedureIsPhysical = (ProcedureType.Умерший_должник.GetGuid() = mpRow.procedure_id OrElse ProcedureType.Реализация_Имущества.GetGuid() = mpRow.procedure_id OrElse ProcedureType.Реструктуризация_Долгов.GetGuid() = mpRow.procedure_id)
             End If
             Return _procedureIsPhysical.Value
         End Function
