@@ -340,9 +340,9 @@ Public Class LivingWageRepaymentBridge
 			' The debtor's own sum is updated only for Employed or Retiree. Other statuses keep
 			' the previous value.
 			Select Case livingWageInfo.EmployeeStatus
-				Case EmployeeStatus.Employed
+				Case EmployeeStatus.Employable
 					livingWageInfo.DebtorLivingWageSum = dlg.sumForEmploable
-				Case EmployeeStatus.Retiree
+				Case EmployeeStatus.Pensioner
 					livingWageInfo.DebtorLivingWageSum = dlg.sumForPensioner
 			End Select
 
