@@ -304,7 +304,7 @@ Public Class MailOutCreator
                 If System.IO.File.Exists(attachedFilePath) Then
                     ' The folder is keyed by the row's mail_id before the row is saved, so
                     ' attachments match the record that is created later.
-                    Dim mailFolder = MailAttachmentFolder.GetPath(_manProcId, mailoutrow.mail_id, DBCommon.MailTypeEnum.MailOut, True)
+                    Dim mailFolder = Global.App.Interop.CorrespondenceFolders.GetOrCreateCaseFolder(_manProcId, mailoutrow.mail_id, DBCommon.MailTypeEnum.MailOut, True)
                     Dim fileName = System.IO.Path.GetFileName(attachedFilePath)
                     ' On a name clash, the date and time are added and colons become dots.
                     ' Example: "act.pdf" becomes "act_<short date>_14.05.33.pdf".
