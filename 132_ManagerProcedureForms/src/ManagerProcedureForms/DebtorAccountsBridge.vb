@@ -116,7 +116,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Sub EVRONOOpenExportForm(owner As Form, debtorId As Guid) Implements IDebtorAccountsTabBridge.EVRONOOpenExportForm
-            valvinia.[mod].evrono.binded.[Module].ExportPackage(Global.Approvals.ApprovalLetters.GetByDebtor(debtorId, DBCommon.MailTypeEnum.MailOut), False, DB.g_Connection.ConnectionString, owner, debtorId)
+            valvinia.[mod].evrono.binded.[Module].ExportPackage(Global.App.Interop.CorrespondenceFolders.GetMailTypeFolder(debtorId, DBCommon.MailTypeEnum.MailOut), False, DB.g_Connection.ConnectionString, owner, debtorId)
         End Sub
 
         Public Sub ShowFormBankPacketRequest(owner As Form) Implements IDebtorAccountsTabBridge.ShowFormBankPacketRequest

@@ -551,7 +551,7 @@ Partial Public Class PacketRequestForm
     End Sub
 
     Private Function CreateFolderForNewFile(fileName As String) As String
-        Dim folderWithFile As String = Approvals.FileStoragePaths.GetFilePath(ManagerProcedureBO.GetByManProcId(_requestLink).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
+        Dim folderWithFile As String = Global.App.Interop.CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(_requestLink).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
         If Not Directory.Exists(folderWithFile) Then
             Directory.CreateDirectory(folderWithFile)
         End If
@@ -580,7 +580,7 @@ Partial Public Class PacketRequestForm
     Private Function CreateNewFileName(fileName As String) As String
         Dim countFile As Integer = 1
         Dim newFileName As String = $"{fileName}_{countFile.ToString()}"
-        Dim tempFolder = Approvals.FileStoragePaths.GetFilePath(ManagerProcedureBO.GetByManProcId(_requestLink).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
+        Dim tempFolder = Global.App.Interop.CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(_requestLink).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
         If Not Directory.Exists(tempFolder) Then
             Directory.CreateDirectory(tempFolder)
         End If
