@@ -112,12 +112,9 @@ Namespace CreditorClaims
         End Function
 
         Public Sub EVRONOOpenExportForm(owner As System.Windows.Forms.Form, amaUserId As Guid) Implements IDebtorAccountsTabBridge.EVRONOOpenExportForm
-            ' The export form is shown without an owner and centred on screen, not over the
+            ' ExportPackage shows the export form modally, centred on screen, not over the
             ' caller's form.
-            Using frm = valvinia.mod.evrono.binded.Module.ExportPackage(App.Interop.CorrespondenceFolders.GetMailTypeFolder(amaUserId, OBVEVO.Data.DBCommon.MailTypeEnum.MailOut), False, OBVEVO.Data.DB.g_Connection.ConnectionString, owner, amaUserId)
-                frm.StartPosition = FormStartPosition.CenterScreen
-                frm.ShowDialog()
-            End Using
+            valvinia.mod.evrono.binded.Module.ExportPackage(App.Interop.CorrespondenceFolders.GetMailTypeFolder(amaUserId, OBVEVO.Data.DBCommon.MailTypeEnum.MailOut), False, OBVEVO.Data.DB.g_Connection.ConnectionString, owner, amaUserId)
         End Sub
 
         Public Sub ShowFormBankPacketRequest(owner As System.Windows.Forms.Form) Implements IDebtorAccountsTabBridge.ShowFormBankPacketRequest
