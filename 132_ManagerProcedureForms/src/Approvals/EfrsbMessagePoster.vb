@@ -130,7 +130,7 @@ Public Class EfrsbMessagePoster
     Public Sub OpenInstruction(ByVal reditorClaim As Integer) Implements IEfrsbPostMessage.OpenInstruction
         ' Zero picks the creditor meetings section by default.
         If reditorClaim = 0 Then
-            reditorClaim = Interop.Instruction.InstructionSectionType.MeetingsOfCreditors
+            reditorClaim = Interop.Instruction.InstructionUrlIds.ChapterMeeting
         End If
         ' Opens the URL with the shell's default handler, usually the browser.
         Process.Start(Interop.Instruction.InstructionUrlHelper.GetUrl(reditorClaim))
