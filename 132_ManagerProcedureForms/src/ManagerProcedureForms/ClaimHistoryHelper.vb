@@ -79,7 +79,7 @@ Public Class ClaimHistoryHelper
     Public Shared Function ShowClaimHistoryDialog(registry As OBVEVO.Data.CreditorRegistryDS, claimId As Guid, Optional relatedId As Guid = Nothing, Optional owner As IWin32Window = Nothing) As ClaimHistoryState
 
         ' Returns Nothing when the dialog is cancelled.
-        Using dialog As New X5(registry, claimId, relatedId)
+        Using dialog As New PaymentHistoryForm(registry, claimId, relatedId)
             If dialog.ShowDialog(owner) = DialogResult.OK Then
 
                 Return New ClaimHistoryState With {
