@@ -138,7 +138,7 @@ Partial Public Class MainController
     Public Sub ShowRequestSettings()
         DataMartStatisticSender.SendStatisticBySection(CStr(483))
         Dim requestSettingsDao = PacketRequestFactory.DataFactory.GetRequestSettingsDAO(DB.g_Connection)
-        Dim bridge As New PacketRequestSettingsBridge()
+        Dim bridge As New MailOutSettingsBridge()
         Dim controller As New RequestSettingsController(requestSettingsDao, bridge, New DataMartStatisticSender())
         Using form As New FormRequestSettings(controller, PathHelper.FormsPath)
             form.ShowDialog()
