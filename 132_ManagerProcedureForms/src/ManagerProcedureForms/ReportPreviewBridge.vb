@@ -791,7 +791,7 @@ Public Class ReportPreviewBridge
             ' only one Word conversion runs at a time.
             SyncLock _lockObject
 
-                Dim processId = OBVEVO.SharpUtils.Statistic.ProcessTimeHelper.Instance.StartSubprocess(OBVEVO.Domain.ProcessTimeHelper.ProcessType.ConvertHtmlToWordByCom)
+                Dim processId = OBVEVO.SharpUtils.Statistic.ProcessTimeHelper.Instance.StartSubprocess(OBVEVO.Domain.ProcessTimeHelper.ProcessType.WordGeneration)
                 wordFilePath = OBVEVO.Reports.BO.ComBO.HtmlToWordTransitive(htmlFile, _lockObject, False, False)
                 OBVEVO.SharpUtils.Statistic.ProcessTimeHelper.Instance.EndSubprocess(processId)
             End SyncLock
@@ -867,7 +867,7 @@ Public Class ReportPreviewBridge
 
                 If imageName = "manager_sign.png" Then
                     Dim containerRegex As New Text.RegularExpressions.Regex("(<div class=" & ChrW(34) & "manager-sign-img-container" & ChrW(34) & ")(.*?)(</div>)",
-                                                          Text.RegularExpressions.RegexOptions.IgnoreCase & Text.RegularExpressions.RegexOptions.Multiline)
+                                                          System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline)
                     If containerRegex.IsMatch(result) Then
                         'заменяем на актуальную картинку
                         For Each match As Text.RegularExpressions.Match In containerRegex.Matches(result)
@@ -894,7 +894,7 @@ Public Class ReportPreviewBridge
                             Dim titleRegex As New Text.RegularExpressions.Regex(titlePattern)
                             signTag = titleRegex.Replace(signTag, String.Empty)
                         End If
-                        result = Text.RegularExpressions.Regex.Replace(result, imagePattern, signTag)
+                        result = System.Text.RegularExpressions.Regex.Replace(result, imagePattern, signTag)
                     End If
                 End If
             Next
