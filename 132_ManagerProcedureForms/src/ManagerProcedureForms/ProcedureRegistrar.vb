@@ -512,10 +512,10 @@ Public Class ProcedureRegistrar
 
         Dim transferForm As New DataTransferForm.DataTransferForm(transferSettings)
         ' Blocks until the transfer form closes. Closing or cancelling it gives a Result other
-        ' than Success, which counts as failure.
+        ' than OK, which counts as failure.
         transferForm.ShowDialog(AppState.MainForm)
 
-        Return transferForm.Result = DataTransferResult.Success
+        Return transferForm.Result = DataTransferResult.OK
     End Function
 
     ''' <summary>
