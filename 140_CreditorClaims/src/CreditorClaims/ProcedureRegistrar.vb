@@ -319,7 +319,7 @@ Public Class ProcedureRegistrar
 
             If dlr = DialogResult.OK Then
                 cpi = frm.CourtProcInfo
-                Dim dc2 = frm.Result
+                Dim dc2 = frm._exitAction
                 Return dc2
             Else
                 Return ProcedureNavigation.Cancel
