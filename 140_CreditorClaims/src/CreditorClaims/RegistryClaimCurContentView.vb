@@ -150,7 +150,7 @@ Public Class RegistryClaimCurContentView
         ' for this procedure passes.
         Dim HintsString As String = "* Р - имеется связанный расход"
 
-        If ItemListCreditorClaimController.CheckAvailableForThisProcedure(AMAState.ProcedureID, Nothing) Then
+        If GARTARO.Data.CS.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(AMAState.ProcedureID) Then
             HintsString = HintsString & ", З - расход на залоговое имущество"
         End If
         HintsString = HintsString & ", Н - не учитывается в массовом погашении"
