@@ -231,7 +231,7 @@ Namespace CreditorClaims
                     Dim can_add As Boolean = True
                     ' An excluded date still closes the running period but never becomes the next
                     ' start. With dates A, B (excluded) and C, the result is A–B and A–C.
-                    For Each d In Me.ExcludedDates
+                    For Each d As Object In Me.ExcludedDates
                         ' Each entry must convert with CDate, or an InvalidCastException stops the
                         ' loop. This comparison includes the time of day, unlike the string
                         ' comparison above.
