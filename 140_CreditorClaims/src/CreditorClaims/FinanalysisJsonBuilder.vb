@@ -104,7 +104,7 @@ Namespace CreditorClaims
         Private Function PrepareParameters(row As FinanalizDS.FinanalizRow) As ПараметрыМодель
             ' CInt rounds the refinancing rate to the nearest integer, and halves go to the even
             ' neighbour: 7.5 becomes 8 and 8.5 also becomes 8.
-            Dim res As ПараметрыМодель = New ПараметрыМодель With {.Наименование = row.name, .Составлен_на_дату = row.date_created.ToString("dd.MM.yyyy"), .Единица_измерения = row.unit, .Ставка_рефинансирования = CInt(row.refinancing_rate), .Учитывать_в_документах = row.active, .Шаг = row._step.ToString(), .Отчетный_период = New ОтчетныйПериодМодель(row.date_start.ToString("dd.MM.yyyy"), row.date_finish.ToString("dd.MM.yyyy"))}
+            Dim res As ПараметрыМодель = New ПараметрыМодель With {.Наименование = row.name, .Составлен_на_дату = row.date_created.ToString("dd.MM.yyyy"), .Единица_измерения = row.unit, .Ставка_рефинансирования = CInt(row.refinancing_rate), .Учитывать_в_документах = row.active, .Шаг = row.[step].ToString(), .Отчетный_период = New ОтчетныйПериодМодель(row.date_start.ToString("dd.MM.yyyy"), row.date_finish.ToString("dd.MM.yyyy"))}
             res.Расчетная_сетка = PrepareEstimatedgrid(row)
             Return res
         End Function
