@@ -330,7 +330,7 @@ Namespace App.Balance
         ''' only computed values, in the columns after the code, are bold.
         ''' </summary>
         Private Sub ReportFocusedCustomColor(ByVal sender As Object, ByVal e As CellFormatEventArgs)
-            Dim dt As DataTable = CType(e.Source.List, DataView).Table
+            Dim dt As System.Data.DataTable = CType(e.Source.List, DataView).Table
             Dim row As InternalDS.MngFinanalizDataRow = CType(dt.Rows(e.Row), InternalDS.MngFinanalizDataRow)
 
             Select Case (row.level)
@@ -355,7 +355,7 @@ Namespace App.Balance
         ''' The lease and cr90 rows have an empty code and are reopened below.
         ''' </summary>
         Private Sub SetCellEditStateHandler(ByVal sender As Object, ByVal e As CellEditStateEventArgs)
-            Dim dt As DataTable = CType(e.Source.List, DataView).Table
+            Dim dt As System.Data.DataTable = CType(e.Source.List, DataView).Table
             Dim row As InternalDS.MngFinanalizDataRow = CType(dt.Rows(e.Row), InternalDS.MngFinanalizDataRow)
 
             If (row.IscodeNull()) Then
