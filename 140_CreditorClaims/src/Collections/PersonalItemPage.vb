@@ -646,7 +646,7 @@ Public Class PersonalItemPage
 
     Public Function OpenAddingAccountForm() As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.PersonalItem.IExternalPersonalItem.OpenAddingAccountForm
         Dim data = DeptorAccountBO.GetByDeptorId(AMAState.DebtorID)
-        Dim bridge = New CreditorClaims.DebtorAccountBridge()
+        Dim bridge = New ManagerProcedureForms.DebtorAccountBridge()
         Dim result = String.Empty
 
         Dim formDebtorAccount = New FormDebtorAccount(CreditorClaims.LicenseManager2.CurrentLicense.license_id, CreditorClaims.WorkspaceState.MaxSupportDate, bridge,
@@ -740,7 +740,7 @@ Public Class PersonalItemPage
             Dim licenseId As String = String.Empty
             If CreditorClaims.LicenseManager2.CurrentLicense IsNot Nothing Then licenseId = CreditorClaims.LicenseManager2.CurrentLicense.license_id
             Dim maxSupportDate = CreditorClaims.WorkspaceState.MaxSupportDate
-            Dim debtorAccountForm = New CreditorClaims.DebtorAccountBridge()
+            Dim debtorAccountForm = New ManagerProcedureForms.DebtorAccountBridge()
             Dim modelResult = ExpensesForSecuringCollateralPropertyController.OpenFormExpensesForSecuringCollateralProperty(AMAState.ManProcId, _attacedFilesId, infoForClaimPaidModel,
                                                                                                              CType(myPropertyForm,
                                                                                                              IExpensesForSecuringCollateralProperty),
