@@ -129,7 +129,7 @@ Partial Class RegistryClaimsPanelBottom
     Private Shared Sub SendStatistic()
         ' DirectCast throws InvalidCastException if the controller instance does not implement
         ' MainController.
-        DirectCast(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.DMAMAStat330UC, Nothing)
+        DirectCast(AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.DMAMAStat330UC, Nothing)
     End Sub
 
 End Class
