@@ -90,7 +90,7 @@ Public Class MassPaymentAccounts
 
     Public Shared Function BuildAccountModel(managerProcedureId As Guid, debtorId As Guid) As MassPaymentAccountModel
         Dim accounts = New MassPaymentAccountModel
-        ' Descending on a Boolean puts known group types first and Unknown last. Known groups are
+        ' Descending on a Boolean puts known group types first and None (undefined) last. Known groups are
         ' then ordered by type value, then by name.
         accounts.AccountGroups = LoadAccountGroups(managerProcedureId, DB.g_Connection).OrderByDescending(Function(grp) grp.GroupType <> MassPaymentAccountGroupInfo.MassPaymentAccountGroupType.None).ThenBy(Function(grp) grp.GroupType).ThenBy(Function(grp) grp.Name).ToList()
         accounts.Accounts = LoadAccounts(debtorId, DB.g_Connection).ToList
