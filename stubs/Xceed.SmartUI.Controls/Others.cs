@@ -176,11 +176,11 @@ namespace Xceed.SmartUI.Controls.ExplorerTaskPane
             }
         }
 
+        /// <summary>Space between the groups.</summary>
+        public int GroupSpacing { get; set; } = 6;
+
         /// <summary>Space at the left and right of the groups.</summary>
         public int MarginWidth { get; set; } = 4;
-
-        /// <summary>Space between one group's last task and the next group.</summary>
-        public int GroupSpacing { get; set; } = 6;
 
         protected override void OnPaint(PaintEventArgs e)
         {

@@ -144,7 +144,7 @@ Public Class LivingWageRepaymentBridge
 	''' Получение параметров преамбулы.
 	''' </summary>
 	Public Function GetPreambleParams(manProcId As Guid, managerId As Guid, debtorId As Guid) As PreambleParams Implements IMassiveRepaymentBridge.GetPreambleParams
-		Dim dao As IPacketRequestDAO(Of DebtorInfo, ManagerInfo, ManagerProcedureInfo) =
+		Dim dao As IPacketRequestDAO(Of OBVEVO.Domain.PacketRequest.DebtorInfo, ManagerInfo, ManagerProcedureInfo) =
 				PacketRequestFactory.DataFactory.GetPacketRequestDAO(DB.g_Connection)
 
 		Dim managerProcedure As ManagerProcedureInfo =
@@ -157,7 +157,7 @@ Public Class LivingWageRepaymentBridge
 				   dao.GetManagerById(managerId))
 
 		'Получаем информацию о должнике:
-		Dim debtor As DebtorInfo = Nothing
+		Dim debtor As OBVEVO.Domain.PacketRequest.DebtorInfo = Nothing
 
 		debtor = dao.GetDebtorById(debtorId)
 
@@ -340,9 +340,9 @@ Public Class LivingWageRepaymentBridge
 			' The debtor's own sum is updated only for Employed or Retiree. Other statuses keep
 			' the previous value.
 			Select Case livingWageInfo.EmployeeStatus
-				Case EmployeeStatus.Employed
+				Case EmployeeStatus.Employable
 					livingWageInfo.DebtorLivingWageSum = dlg.sumForEmploable
-				Case EmployeeStatus.Retiree
+				Case EmployeeStatus.Pensioner
 					livingWageInfo.DebtorLivingWageSum = dlg.sumForPensioner
 			End Select
 

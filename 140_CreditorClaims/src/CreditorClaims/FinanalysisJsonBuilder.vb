@@ -104,7 +104,7 @@ Namespace CreditorClaims
         Private Function PrepareParameters(row As FinanalizDS.FinanalizRow) As ПараметрыМодель
             ' CInt rounds the refinancing rate to the nearest integer, and halves go to the even
             ' neighbour: 7.5 becomes 8 and 8.5 also becomes 8.
-            Dim res As ПараметрыМодель = New ПараметрыМодель With {.Наименование = row.name, .Составлен_на_дату = row.date_created.ToString("dd.MM.yyyy"), .Единица_измерения = row.unit, .Ставка_рефинансирования = CInt(row.refinancing_rate), .Учитывать_в_документах = row.active, .Шаг = row._step.ToString(), .Отчетный_период = New ОтчетныйПериодМодель(row.date_start.ToString("dd.MM.yyyy"), row.date_finish.ToString("dd.MM.yyyy"))}
+            Dim res As ПараметрыМодель = New ПараметрыМодель With {.Наименование = row.name, .Составлен_на_дату = row.date_created.ToString("dd.MM.yyyy"), .Единица_измерения = row.unit, .Ставка_рефинансирования = CInt(row.refinancing_rate), .Учитывать_в_документах = row.active, .Шаг = row.[step].ToString(), .Отчетный_период = New ОтчетныйПериодМодель(row.date_start.ToString("dd.MM.yyyy"), row.date_finish.ToString("dd.MM.yyyy"))}
             res.Расчетная_сетка = PrepareEstimatedgrid(row)
             Return res
         End Function
@@ -231,7 +231,7 @@ Namespace CreditorClaims
                     Dim can_add As Boolean = True
                     ' An excluded date still closes the running period but never becomes the next
                     ' start. With dates A, B (excluded) and C, the result is A–B and A–C.
-                    For Each d In Me.ExcludedDates
+                    For Each d As Object In Me.ExcludedDates
                         ' Each entry must convert with CDate, or an InvalidCastException stops the
                         ' loop. This comparison includes the time of day, unlike the string
                         ' comparison above.

@@ -744,6 +744,11 @@ namespace Interop.Datamart
         // apph3: sections the main program sends and no copy of the enum holds
         OpenDependentsFromTransaction = 9301,
         dmssEditCourtBankKU = 9302,
-        dmssEditCourtBankFU = 9303
+        dmssEditCourtBankFU = 9303,
+        // apph4: the report statuses the report preview sends (ReportPreviewBridge)
+        РазделМайПроцедура_Отчеты_Утвердить_Один = 4401,
+        РазделМайПроцедура_Отчеты_ОтправкаКредиторам = 4402,
+        РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один = 4403,
+        РазделМайПроцедура_Отчеты_передан_АУ = 4404
     }
 }
