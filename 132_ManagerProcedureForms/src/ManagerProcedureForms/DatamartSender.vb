@@ -85,7 +85,7 @@ Namespace ManagerProcedureForms
 
             ' These statistics are sent once the dialog closes with OK, before the transfer
             ' confirmation, so they are recorded even if the user then answers No.
-            If Not exposureResult.Recepients.Empty Then
+            If Not exposureResult.Recepients.HasNoRecipients() Then
                 If exposureResult.Recepients.ToAll Then
                     app.DoSendStatisticToDatamart(DMStatisticSections.KMBiddingPrepareSetAllRecepients, Nothing)
                 End If

@@ -67,7 +67,7 @@ Namespace CreditorClaims
 						Dim baseBiddingController = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
 						' The statistics sections for the chosen recipients are sent before
 						' dm_Submit. The sending order is ToAll, then ToPro, then Submit.
-						If Not editResult.Recepients.Empty() Then
+						If Not editResult.Recepients.HasNoRecipients() Then
 							If editResult.Recepients.ToAll Then
 								baseBiddingController.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.KMBiddingPrepareSetAllRecepients, Nothing)
 							End If
