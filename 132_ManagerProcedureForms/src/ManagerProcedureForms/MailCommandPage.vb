@@ -202,7 +202,7 @@ Namespace ManagerProcedureForms
                 Case MailDirection.Outcoming
                     retVal = forms.OfType(Of MailOutProps.MailOutPropsForm).Any
                 Case MailDirection.Incoming
-                    retVal = forms.OfType(Of MailOutProps.MailInPropsForm).Any
+                    retVal = forms.OfType(Of MailRegistryForms.MailInPropsForm).Any
             End Select
             Return retVal
         End Function

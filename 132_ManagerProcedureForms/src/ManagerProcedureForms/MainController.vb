@@ -21,11 +21,14 @@ Namespace ManagerProcedureForms
 		Private _procedureCache As OBVEVO.Data.ProcedureDS = Nothing
 
 		Private WithEvents xTimer As New Windows.Forms.Timer()
-		Public ReadOnly Property AMAState As CreditorClaims.WorkspaceState
+		Public Property AMAState As CreditorClaims.WorkspaceState
 			Get
 				' CType throws if the view's State is not an WorkspaceState.
 				Return CType(Me.View.State, CreditorClaims.WorkspaceState)
 			End Get
+			Set(value As CreditorClaims.WorkspaceState)
+				Me.View.State = value
+			End Set
 		End Property
 
 		Public Sub New(ByVal assport As IView)

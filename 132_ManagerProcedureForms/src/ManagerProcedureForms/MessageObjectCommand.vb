@@ -236,7 +236,7 @@ Namespace ManagerProcedureForms
 
             Select Case MailType
                 Case OBVEVO.Data.DBCommon.MailTypeEnum.MailIn
-                    Dim mailInForm As New MailOutProps.MailInPropsForm(manProcId, mailId, authorId, Guid.Empty, False)
+                    Dim mailInForm As New MailRegistryForms.MailInPropsForm(manProcId, mailId, authorId, Guid.Empty, False)
                     mailInForm.ShowDialog(_mainForm)
                 Case OBVEVO.Data.DBCommon.MailTypeEnum.MailOut
                     Dim mailOutForm As New MailOutProps.MailOutPropsForm(manProcId, mailId, authorId, Guid.Empty, False, False, Nothing, 0)
