@@ -204,7 +204,7 @@ Public Class PersonalItemController
 
 
     Public Function GetProcedureTypeName(ByVal procedureId As Guid) As String
-        Dim PresentPRocedureType As ProcedureType = DBCommon.GetProcedureType(procedureId, Nothing)
+        Dim PresentPRocedureType As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(procedureId, Nothing)
         Return DBCommon.GetShortCurrentProcedureName(PresentPRocedureType)
 
     End Function

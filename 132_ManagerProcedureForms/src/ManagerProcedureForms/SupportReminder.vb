@@ -47,7 +47,7 @@ Namespace ManagerProcedureForms
             appointment.Type = CInt(GARTARO.Domain.AppointmentType.SupportEndBackupRemind)
             appointment.IsUnread = True
             appointment.UpdatedDate = DateTime.Now
-            Dim histories As List(Of GARTARO.Domain.TaskHistory) = TaskHistoryHelper.CreateHistoryItem(WorkspaceState.CurrentUser)
+            Dim histories As String = TaskHistoryHelper.CreateHistoryItem(WorkspaceState.CurrentUser)
             appointment.Histories = histories
             appointment.AuthorID = WorkspaceState.CurrentUser.Id
             appointment.AssigneeId = WorkspaceState.CurrentUser.Id
