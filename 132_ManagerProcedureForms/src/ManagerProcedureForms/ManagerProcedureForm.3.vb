@@ -103,7 +103,7 @@ Partial Public Class ManagerProcedureForm
     End Sub
 
     Public Sub New(manProcId As Guid, tabName As String, fieldName As String)
-        Me.New(manProcId, tabName)
+        Me.New(manProcId, tabName, CType(Nothing, SettingFlagsState))
 
         Try
             ' Controls.Find searches nested controls. A missing field, or one that is not a

@@ -1,0 +1,14 @@
+Imports OBVEVO.Data
+
+Partial Public Class CreditorClaimForm
+
+    ''' <summary>The history record whose expense (outcome_id) the form was opened from.</summary>
+    Private Function IsLinkedToOutcome(row As CreditorRegistryDS.CreditorClaimHistoryRow) As Boolean
+        Return Not row.Isoutcome_idNull() AndAlso row.outcome_id = OpenExpenseId
+    End Function
+
+    ''' <summary>The registry row the claim belongs to.</summary>
+    Private Function MatchesRegistry(row As CreditorRegistryDS.CreditorRegistryRow) As Boolean
+        Return row.registry_id = GetClaimRow.registry_id
+    End Function
+End Class
