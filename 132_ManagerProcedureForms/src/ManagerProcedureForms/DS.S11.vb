@@ -209,14 +209,14 @@ Namespace ManagerProcedureForms
                 Dim bf As New List(Of List(Of OBVEVO.UI.FilterSimple))
                 ' The result is used only to check whether the predefined filters produce anything
                 ' before the list is split.
-                Dim f = fill(PredefinedFilters)
+                Dim f = ToFilterSimpleList(PredefinedFilters)
 
                 If f IsNot Nothing Then
-                    bf.Add(fill(CType(PredefinedFilters.Cast(Of NamedCustomDBFilter)().Take(cntPrevFilters).ToList, System.Collections.IList)))
-                    bf.Add(fill(CType(PredefinedFilters.Cast(Of NamedCustomDBFilter)().Skip(cntPrevFilters).ToList, System.Collections.IList)))
+                    bf.Add(ToFilterSimpleList(CType(PredefinedFilters.Cast(Of NamedCustomDBFilter)().Take(cntPrevFilters).ToList, System.Collections.IList)))
+                    bf.Add(ToFilterSimpleList(CType(PredefinedFilters.Cast(Of NamedCustomDBFilter)().Skip(cntPrevFilters).ToList, System.Collections.IList)))
                 End If
 
-                f = fill(CType(BuildFilter(), System.Collections.IList))
+                f = ToFilterSimpleList(CType(GetUserFilters(), System.Collections.IList))
 
                 If f IsNot Nothing Then
                     bf.Add(f)

@@ -11,4 +11,9 @@ Partial Public Class CreditorClaimForm
     Private Function MatchesRegistry(row As CreditorRegistryDS.CreditorRegistryRow) As Boolean
         Return row.registry_id = GetClaimRow.registry_id
     End Function
+
+    ''' <summary>A co-owner that is not among the contacts excluded from the group.</summary>
+    Private Function IsNotExcluded(contactId As Guid) As Boolean
+        Return Not ExcludedContactIds.Contains(contactId)
+    End Function
 End Class
