@@ -1,5 +1,6 @@
 Imports OBVEVO.Data
 
+Namespace CreditorClaims
 Partial Public Class CreditorClaimForm
 
     ''' <summary>The history record whose expense (outcome_id) the form was opened from.</summary>
@@ -17,3 +18,4 @@ Partial Public Class CreditorClaimForm
         Return Not ExcludedContactIds.Contains(contactId)
     End Function
 End Class
+End Namespace
