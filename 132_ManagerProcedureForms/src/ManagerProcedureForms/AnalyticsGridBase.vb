@@ -75,7 +75,7 @@ Public MustInherit Class AnalyticsGridBase
     Private Sub Grid_AddingDataRow(ByVal sender As Object, ByVal e As AddingDataRowEventArgs)
         Dim gc As GridControl = DirectCast(sender, GridControl)
         ' Rows still waiting in the queue are drawn entirely in bold, derived from the grid font.
-        If CodeAndDescriptionAttribute.GetValueByCode(GetType(StatusRequest), e.DataRow.Cells("status").Value.ToString()) = StatusRequest.WaitInQueue Then
+        If CodeAndDescriptionAttribute.GetValueByCode(GetType(OBVEVO.UIBase.StatusRequest), e.DataRow.Cells("status").Value.ToString()) = OBVEVO.UIBase.StatusRequest.NotReady Then
             For Each gridCell As Cell In e.DataRow.Cells
                 gridCell.Font = New Font(gc.Font, FontStyle.Bold)
             Next
