@@ -26,4 +26,27 @@ public class ConsoleTests
         Assert.NotEqual(0, console.ExitCode);
         Assert.Contains("string data is not part of the sources", output.Result + error);
     }
+
+    [Fact]
+    public void TransferSettingsAreReadFromTheJsonFileTheProgramWrites()
+    {
+        var file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".json");
+        var user = Guid.NewGuid();
+        File.WriteAllText(file, "{\"UserId\":\"" + user + "\",\"AddElrolorOutcomes\":true,\"IsConfirmedOutcomes\":true,\"Procedures\":[]}");
+        try
+        {
+            var load = Type.GetType("Api.ExchangeProgram, DataTransfer_Console").GetMethod("LoadTransferSettings",
+                    System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static);
+            var settings = (OBVEVO.DataExchange.DataTransferSettings)load.Invoke(null, new object[] { file });
+
+            Assert.Equal(user, settings.UserId);
+            Assert.True(settings.AddElrolorOutcomes && settings.IsConfirmedOutcomes);
+            Assert.False(settings.ShouldSaveClaims);
+            Assert.Empty(settings.Procedures);
+        }
+        finally
+        {
+            File.Delete(file);
+        }
+    }
 }
