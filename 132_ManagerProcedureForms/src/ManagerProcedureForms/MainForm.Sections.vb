@@ -528,7 +528,7 @@ Partial Public Class MainController
         m_Inst = New AccountingIncomeController(View)
         AMAState.AccountingSummarySectionKey = "AccountingIncomeSection"
         AMAState.AccountingSummaryReportKey = "AccountingIncomeSection"
-        AMAState.ContentView = New AccountingIncomeGrid()
+        AMAState.ContentView = New AccountingIncomeView()
         LoadContentView()
     End Sub
 

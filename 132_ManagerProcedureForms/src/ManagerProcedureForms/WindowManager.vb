@@ -130,7 +130,7 @@ Public Class WindowManager
                 AccountingAllController.Initialize(_currentFolder.View)
             Case "AccountingIncomeSection"
                 'Бух. отчетность
-                AccountingIncomeController.Create(_currentFolder.View)
+                AccountingIncomeController.CreateInstance(_currentFolder.View)
             Case "AccountingOutcomeSection"
                 'Бух. отчетность
                 AccountingOutcomeController.Create(_currentFolder.View)

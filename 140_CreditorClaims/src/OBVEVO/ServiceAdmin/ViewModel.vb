@@ -595,7 +595,7 @@ Public Class AdminPanelViewModel
     REM <summary>Заполнение ФИО собственной компании</summary>
     REM <remarks></remarks>
     Public Sub FillDataRsitRu()
-        _controller.RunFillDataRsitRu()
+        _controller.RunFillDataDordadorRu()
     End Sub
 
     REM <summary>Открыть форму обслуживания баз данных</summary>
