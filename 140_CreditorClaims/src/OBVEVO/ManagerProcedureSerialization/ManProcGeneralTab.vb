@@ -69,5 +69,8 @@ Namespace OBVEVO.ManagerProcedureSerialization
         <JsonProperty("planApproved")>
         Public PlanApproved As Boolean
 
+        <JsonProperty("procedureStatus")>
+        Public ProcedureStatus As Global.OBVEVO.Domain.ManagerProcedure.ProcedureFinishStatus
+
     End Class
 End Namespace
