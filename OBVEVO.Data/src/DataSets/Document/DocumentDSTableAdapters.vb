@@ -60,7 +60,7 @@ Namespace DocumentGroupValuesDSTableAdapters
         Inherits TableAdapterBase
 
         Public Const SelectText As String = "SELECT DG.document_id, DG.documentgroup_id, AD.procedure_id AS procedure_id, AD.action_id AS action_id, D.name AS documentname," &
-            " D.custom AS customdoc, A.name AS actionname, D.extend AS extend, D.template AS template, D.description AS docdescription, D.excluded AS excluded," &
+            " D.custom AS customdoc, A.name AS actionname, D.extend AS extend, D.template AS template, D.description AS docdescription, COALESCE(D.excluded, FALSE) AS excluded," &
             " D.ref_document_id AS ref_document_id, AD.custom AS customactiondoc, G.name AS groupname, A.priority AS actionpriority" &
             " FROM DocumentGroupValues AS DG INNER JOIN Document AS D ON DG.document_id = D.document_id" &
             " LEFT JOIN DocumentGroup AS G ON DG.documentgroup_id = G.documentgroup_id" &

@@ -187,6 +187,8 @@ Partial Public Class DocumentGroupValuesDS
         
         Private columntemplate As System.Data.DataColumn
         
+        Private columnexcluded As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "DocumentGroupValues"
@@ -288,6 +290,12 @@ Partial Public Class DocumentGroupValuesDS
             End Get
         End Property
         
+        Public ReadOnly Property excludedColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnexcluded
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As DocumentGroupValuesRow
             Get
                 Return CType(Me.Rows(index),DocumentGroupValuesRow)
@@ -306,9 +314,9 @@ Partial Public Class DocumentGroupValuesDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddDocumentGroupValuesRow(ByVal action_id As System.Guid, ByVal customdoc As String, ByVal document_id As System.Guid, ByVal documentgroup_id As System.Guid, ByVal editable As String, ByVal extend As String, ByVal groupname As String, ByVal procedure_id As System.Guid, ByVal ref_document_id As System.Guid, ByVal status As String, ByVal template As String) As DocumentGroupValuesRow
+        Public Overloads Function AddDocumentGroupValuesRow(ByVal action_id As System.Guid, ByVal customdoc As String, ByVal document_id As System.Guid, ByVal documentgroup_id As System.Guid, ByVal editable As String, ByVal extend As String, ByVal groupname As String, ByVal procedure_id As System.Guid, ByVal ref_document_id As System.Guid, ByVal status As String, ByVal template As String, ByVal excluded As Boolean) As DocumentGroupValuesRow
             Dim rowDocumentGroupValuesRow As DocumentGroupValuesRow = CType(Me.NewRow,DocumentGroupValuesRow)
-            rowDocumentGroupValuesRow.ItemArray = New Object() {action_id, customdoc, document_id, documentgroup_id, editable, extend, groupname, procedure_id, ref_document_id, status, template}
+            rowDocumentGroupValuesRow.ItemArray = New Object() {action_id, customdoc, document_id, documentgroup_id, editable, extend, groupname, procedure_id, ref_document_id, status, template, excluded}
             Me.Rows.Add(rowDocumentGroupValuesRow)
             Return rowDocumentGroupValuesRow
         End Function
@@ -334,6 +342,7 @@ Partial Public Class DocumentGroupValuesDS
             Me.columnref_document_id = Me.Columns("ref_document_id")
             Me.columnstatus = Me.Columns("status")
             Me.columntemplate = Me.Columns("template")
+            Me.columnexcluded = Me.Columns("excluded")
         End Sub
         
         Private Sub InitClass()
@@ -359,6 +368,8 @@ Partial Public Class DocumentGroupValuesDS
             Me.Columns.Add(Me.columnstatus)
             Me.columntemplate = New System.Data.DataColumn("template", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntemplate)
+            Me.columnexcluded = New System.Data.DataColumn("excluded", GetType(Boolean), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnexcluded)
         End Sub
         
         Public Function NewDocumentGroupValuesRow() As DocumentGroupValuesRow
@@ -560,6 +571,19 @@ Partial Public Class DocumentGroupValuesDS
             End Set
         End Property
         
+        Public Property excluded() As Boolean
+            Get
+                Try 
+                    Return CType(Me(Me.tableDocumentGroupValues.excludedColumn),Boolean)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableDocumentGroupValues.excludedColumn) = value
+            End Set
+        End Property
+        
         Public Function Isaction_idNull() As Boolean
             Return Me.IsNull(Me.tableDocumentGroupValues.action_idColumn)
         End Function
@@ -646,6 +670,14 @@ Partial Public Class DocumentGroupValuesDS
         
         Public Sub SettemplateNull()
             Me(Me.tableDocumentGroupValues.templateColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function IsexcludedNull() As Boolean
+            Return Me.IsNull(Me.tableDocumentGroupValues.excludedColumn)
+        End Function
+        
+        Public Sub SetexcludedNull()
+            Me(Me.tableDocumentGroupValues.excludedColumn) = System.Convert.DBNull
         End Sub
     End Class
     
