@@ -51,7 +51,7 @@ Namespace ManagerProcedureForms
             appointment.Histories = histories
             appointment.AuthorID = WorkspaceState.CurrentUser.Id
             appointment.AssigneeId = WorkspaceState.CurrentUser.Id
-            appointment.TaskStatus = GARTARO.Domain.Entity.TaskState.Planned
+            appointment.TaskStatus = OBVEVO.Domain.Appointments.TaskStatuses.Todo
             AppointmentBO.CreateAppointment(appointment, Nothing)
         End Sub
 

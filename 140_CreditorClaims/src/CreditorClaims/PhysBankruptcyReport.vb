@@ -663,11 +663,11 @@ Namespace CreditorClaims
 
             Dim flag As Boolean = True
 
-            If newRes.восстановить = Восстановить.Отсутствует Then
+            If newRes.восстановить = Восстановить.Неопределено Then
                 If Not String.IsNullOrEmpty(res.InfoAboutRestoringDebtor.TypeText) Then
                     flag = False
                 End If
-            ElseIf newRes.восстановить = Восстановить.Не_возможно Then
+            ElseIf newRes.восстановить = Восстановить.Невозможно Then
                 If Not res.InfoAboutRestoringDebtor.TypeText.ToLower().Contains("невозможно") Then
                     flag = False
                 End If
@@ -681,7 +681,7 @@ Namespace CreditorClaims
                 Return flag
             End If
 
-            If newRes.средств = Средств.Отсутствует Then
+            If newRes.средств = Средств.Неопределено Then
                 If Not String.IsNullOrEmpty(res.InfoSufficiencyCoverPayingRemunerationAU.TypeText) Then
                     flag = False
                 End If
