@@ -120,7 +120,7 @@ Public Class MailOutManager
             ProcID = CType(AMABaseController.Instance, MainController).AMAState.ManProcId
             ' Switch only if the workspace shows another procedure, so the refresh below lists the
             ' rows just saved.
-            If _manProcId <> ProcID Then CType(AMABaseController.Instance, MainController).SwitchToProcedure(procRow.manager_id, procRow.deptor_id, procRow.procedure_id)
+            If _manProcId <> ProcID Then CType(AMABaseController.Instance, MainController).SelectManagerProcedure(procRow.manager_id, procRow.deptor_id, procRow.procedure_id)
             ' The sections must be opened and Refresh run before selection, since selection walks
             ' the rows currently in the grid.
             AMABaseController.Instance.DoCommand("MailSection")

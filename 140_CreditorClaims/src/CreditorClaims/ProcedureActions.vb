@@ -34,7 +34,8 @@ Public Class CombinedFilterParams
             Return True
         End If
 
-        If GARTARO.Filters.GUI.FilterTemplateDialog.Exec(workspace.MainForm, New GARTARO.Filters.GUI.FilterTemplateDialogArguments(BaseFilter, New OBVEVO.Data.FO.AMADataMap(), Nothing)) = DialogResult.Cancel Then
+        Dim dialog As New GARTARO.Filters.GUI.FilterTemplateDialog(New GARTARO.Filters.GUI.FilterTemplateDialogArguments(BaseFilter, New OBVEVO.Data.FO.AMADataMap()))
+        If dialog.ShowDialog(workspace.MainForm) = DialogResult.Cancel Then
             Return False
         End If
         Return True
