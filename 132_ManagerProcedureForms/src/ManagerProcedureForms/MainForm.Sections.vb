@@ -121,7 +121,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "ActionNameSection"
         ' Each subsection sets its controller and view before LoadContentView, and records itself
         ' as the action section to reopen.
-        m_Inst = New ActionNameController(View)
+        m_Inst = New ActionController(View)
         AMAState.ActionNameSectionKey = "ActionNameSection"
         AMAState.ContentView = New DocumentsGridView()
         LoadContentView()
@@ -129,9 +129,9 @@ Partial Public Class MainController
 
     Public Sub ShowActionGroupSection()
         AMAState.CurrentSection = "ActionGroupSection"
-        m_Inst = New ActionGroupController(View)
+        m_Inst = New ActionDocumentController(View)
         AMAState.ActionNameSectionKey = "ActionGroupSection"
-        AMAState.ContentView = New ActionGroupContentView()
+        AMAState.ContentView = New DocumentGroupsView()
         LoadContentView()
     End Sub
 
@@ -147,17 +147,17 @@ Partial Public Class MainController
 
     Public Sub ShowContactSectionByType()
         AMAState.CurrentSection = "ContactSectionByType"
-        m_Inst = New ContactByTypeController(View)
+        m_Inst = New ContactController(View)
         AMAState.ContactSectionKey = "ContactSectionByType"
-        AMAState.ContentView = New ContactByTypeContentView()
+        AMAState.ContentView = New ContactGridConfig()
         LoadContentView()
     End Sub
 
     Public Sub ShowContactSectionByProcedure()
         AMAState.CurrentSection = "ContactSectionByProcedure"
-        m_Inst = New ContactByProcedureController(View)
+        m_Inst = New ContactController(View)
         AMAState.ContactSectionKey = "ContactSectionByProcedure"
-        AMAState.ContentView = New ContactByProcedureContentView()
+        AMAState.ContentView = New ContactGridConfig()
         LoadContentView()
     End Sub
 
@@ -297,7 +297,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "RegistryClaimSection"
         m_Inst = New RegistryClaimController(View)
         AMAState.RegistryClaimSectionKey = "RegistryClaimSection"
-        AMAState.ContentView = New RegistryClaimContentView()
+        AMAState.ContentView = New RegistryClaimView()
         LoadContentView()
     End Sub
 
@@ -336,7 +336,7 @@ Partial Public Class MainController
         m_Inst = New RegistryCreditorCurController(View)
         AMAState.RegistryClaimCurSectionKey = "RegistryCreditorCurSection"
         AMAState.AccountingSummaryReportKey = "RegistryCreditorCurSection"
-        AMAState.ContentView = New RegistryCreditorCurContentView()
+        AMAState.ContentView = New RegistryCreditorCurView()
         LoadContentView()
     End Sub
 
@@ -352,17 +352,17 @@ Partial Public Class MainController
 
     Public Sub ShowRegistryObjectBuildingsSection()
         AMAState.CurrentSection = "RegistryObjectBuildingsSection"
-        m_Inst = New RegistryObjectBuildingsController(View)
+        m_Inst = New BuildingsController(View)
         AMAState.RegistryClaimBuildingsSectionKey = "RegistryObjectBuildingsSection"
-        AMAState.ContentView = New RegistryObjectBuildingsContentView()
+        AMAState.ContentView = New RegistryBuildingsGrid()
         LoadContentView()
     End Sub
 
     Public Sub ShowRegistryClaimBuildingsSection()
         AMAState.CurrentSection = "RegistryClaimBuildingsSection"
-        m_Inst = New RegistryClaimBuildingsController(View)
+        m_Inst = New RegistryClaimsController(View)
         AMAState.RegistryClaimBuildingsSectionKey = "RegistryClaimBuildingsSection"
-        AMAState.ContentView = New RegistryClaimBuildingsContentView()
+        AMAState.ContentView = New ClaimBuildingsView()
         LoadContentView()
     End Sub
 
@@ -370,7 +370,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "RegistryCreditorBuildingsSection"
         m_Inst = New RegistryCreditorBuildingsController(View)
         AMAState.RegistryClaimBuildingsSectionKey = "RegistryCreditorBuildingsSection"
-        AMAState.ContentView = New RegistryCreditorBuildingsContentView()
+        AMAState.ContentView = New CreditorBuildingsView()
         LoadContentView()
     End Sub
 
@@ -420,7 +420,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailOrderSection"
         m_Inst = New MailOrderController(View)
         AMAState.MailOutSectionKey = "MailOrderSection"
-        AMAState.ContentView = New MailOrderContentView()
+        AMAState.ContentView = New MailOrderGrid()
         LoadContentView()
     End Sub
 
@@ -428,7 +428,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailOtherSection"
         m_Inst = New MailOtherController(View)
         AMAState.MailOutSectionKey = "MailOtherSection"
-        AMAState.ContentView = New MailOtherContentView()
+        AMAState.ContentView = New MailOtherGrid()
         LoadContentView()
     End Sub
 
@@ -454,32 +454,32 @@ Partial Public Class MainController
 
     Public Sub ShowMassaAllByGroupSection()
         AMAState.CurrentSection = "MassaAllSectionByGroup"
-        m_Inst = New MassaByGroupController(View)
+        m_Inst = New EstateController(View)
         AMAState.MassaAllSectionKey = "MassaAllSectionByGroup"
-        AMAState.ContentView = New MassaByGroupContentView()
+        AMAState.ContentView = New GroupMassaGrid()
         LoadContentView()
     End Sub
 
     Public Sub ShowMassaAllByListSection()
         AMAState.CurrentSection = "MassaAllSectionByList"
-        m_Inst = New MassaByListController(View)
+        m_Inst = New EstateController(View)
         AMAState.MassaAllSectionKey = "MassaAllSectionByList"
-        AMAState.ContentView = New MassaByListContentView()
+        AMAState.ContentView = New ListMassaGrid()
         LoadContentView()
     End Sub
 
     Public Sub ShowMassaDeptorsPropertySection()
         AMAState.CurrentSection = "MassaDeptorsPropertySection"
-        m_Inst = New MassaDeptorsPropertyController(View)
+        m_Inst = New DebtorsPropertyController(View)
         AMAState.MassaAllSectionKey = "MassaDeptorsPropertySection"
-        AMAState.ContentView = New MassaDeptorsPropertyContentView()
+        AMAState.ContentView = New DebtorsPropertyGrid()
         LoadContentView()
     End Sub
 
     Public Sub ShowFASection()
         AMAState.CurrentSection = "FASection"
         m_Inst = New FinancialAnalysisController(View)
-        AMAState.ContentView = New Global.App.Analytics.Requests.FAContentView()
+        AMAState.ContentView = New Global.App.Payments.FinanalizWebBridge()
         LoadContentView()
     End Sub
 
@@ -516,10 +516,10 @@ Partial Public Class MainController
 
     Public Sub ShowAccountingSummarySection()
         AMAState.CurrentSection = "AccountingSummarySection"
-        m_Inst = New AccountingSummaryController(View)
+        m_Inst = New AccountingAllController2(View)
         AMAState.AccountingSummarySectionKey = "AccountingSummarySection"
         AMAState.AccountingSummaryReportKey = "AccountingSummarySection"
-        AMAState.ContentView = New AccountingSummaryContentView()
+        AMAState.ContentView = New AccountSummaryView()
         LoadContentView()
     End Sub
 

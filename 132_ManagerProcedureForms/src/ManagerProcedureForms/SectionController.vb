@@ -52,7 +52,7 @@ Namespace ManagerProcedureForms
         Public Sub ShowProcedureTemplates()
             AMAState.CurrentSection = SectionKeys.ProcedureSectionKey
             AMABaseController.m_Inst = New ProcedureTemplateController(View)
-            AMAState.ContentView = New ProcedureTemplateContentView()
+            AMAState.ContentView = New ProcedureTemplateGrid()
 
             ' The toolbar with the procedure chooser is shown only in the action section.
             AMAState.FormActionTemplate.toolbarMain.Visible = False
@@ -63,7 +63,7 @@ Namespace ManagerProcedureForms
         Public Sub ShowActionTemplates()
             AMAState.CurrentSection = SectionKeys.ActionSectionKey
             AMABaseController.m_Inst = New ActionTemplateController(View)
-            AMAState.ContentView = New ActionTemplateContentView()
+            AMAState.ContentView = New ActionTemplateGrid()
 
             AMAState.FormActionTemplate.toolbarMain.Visible = True
             ' The procedure list is filled before the view loads, so an unknown ProcedureID is
@@ -76,7 +76,7 @@ Namespace ManagerProcedureForms
             AddHandler AMAState.GridContentView.ChangedSelectedRows, AddressOf FormView_ChangedSelectedRows
             ApplyColumnSettings()
             ShowContent(AMAState.ContentView)
-            AMAState.FormActionTemplate.UpdateProcedureTitle()
+            AMAState.FormActionTemplate.UpdateProcedureName()
             OnLoaded()
         End Sub
 
