@@ -58,11 +58,11 @@ Namespace ManagerProcedureForms
             ' The default-document path only opens the document browser. It does not change the
             ' assembly date and does not open the report form.
             If useDefaultDocument Then
-                Me.ShowDocumentBrowser("000000d1-0000-0000-0000-000000000000", String.Empty)
+                Me.OpenWebDocumentBrowser("000000d1-0000-0000-0000-000000000000", String.Empty)
             Else
                 Try
                     Dim assemblyCache = Me.CurrentState.AssemblySourceCache
-                    Dim startDate As DateTime = GetCurrentAssemblyDateOrBuilder()
+                    Dim startDate As DateTime = GetCurrentAssemblyDate(Me.AssemblyType)
                     ' The report is built for the current assembly date stored on the procedure,
                     ' so that date is switched to the cached assembly's date only while the report
                     ' form is open. Both assignments pass False as the last argument.
