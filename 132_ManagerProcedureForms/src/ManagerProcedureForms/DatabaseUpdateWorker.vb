@@ -1209,7 +1209,7 @@ Public Class DatabaseUpdateWorker
 
     Private Sub UpdateMortgageeTo32301(ByVal version As System.Version, ByVal connection As IDbConnection, ByVal transaction As IDbTransaction)
         If (version.Major = 3 AndAlso version.Minor = 230 AndAlso version.Build = 1) Then
-            Dim Update = New ItemList.PersonalPropertyUpdateMortgageeTo32301(connection,
+            Dim Update = New OBVEVO.DBUpdate.ItemList.PersonalPropertyUpdateMortgageeTo32301(connection,
                 transaction)
             Update.Update()
         End If
@@ -1217,7 +1217,7 @@ Public Class DatabaseUpdateWorker
 
     Private Sub UpdatePersonalPropertySaleTo3280(ByVal version As System.Version, ByVal connection As IDbConnection, ByVal transaction As IDbTransaction)
         If (version.Major = 3 AndAlso version.Minor = 280 AndAlso version.Build < 0) Then
-            Dim Update = New ItemList.PersonalPropertyUpdateSale2702To3280(connection,
+            Dim Update = New OBVEVO.DBUpdate.ItemList.PersonalPropertyUpdateSale2702To3280(connection,
                 transaction)
             Update.Update()
         End If
@@ -1385,7 +1385,7 @@ Public Class DatabaseUpdateWorker
     ''' <param name="connection"></param>
     Private Sub UpdateItemListTo3200(ByVal version As System.Version, ByVal connection As IDbConnection, ByVal transaction As IDbTransaction)
         If (version.Major = 3 AndAlso version.Minor = 200 AndAlso version.Build < 0) Then
-            Dim Update = New ItemList.ItemListUpdate3190to3200()
+            Dim Update = New OBVEVO.DBUpdate.ItemList.ItemListUpdate3190to3200()
             Update.Update(connection, transaction)
         End If
     End Sub
@@ -1409,7 +1409,7 @@ Public Class DatabaseUpdateWorker
     ''' <param name="connection"></param>
     Private Sub UpdatePersonalItemsTo3210(ByVal version As System.Version, ByVal connection As IDbConnection, ByVal transaction As IDbTransaction)
         If (version.Major = 3 AndAlso version.Minor = 210 AndAlso version.Build < 0) Then
-            Dim Update = New ItemList.PersonalItemToItemList3200To3210()
+            Dim Update = New OBVEVO.DBUpdate.ItemList.PersonalItemToItemList3200To3210()
             Update.Update(connection, transaction)
         End If
     End Sub
@@ -1506,7 +1506,7 @@ Public Class DatabaseUpdateWorker
     ''' <param name="connection"></param>
     Private Sub RemoveUndefinedPersonalItemsTo3220(ByVal version As System.Version, ByVal connection As IDbConnection, ByVal transaction As IDbTransaction)
         If (version.Major = 3 AndAlso version.Minor = 220 AndAlso version.Build < 0) Then
-            Dim Update = New ItemList.PersonalItemRemoveUndefined32103To32200
+            Dim Update = New OBVEVO.DBUpdate.ItemList.PersonalItemRemoveUndefined32103To32200
             Update.Update(connection, transaction)
         End If
     End Sub
@@ -1518,7 +1518,7 @@ Public Class DatabaseUpdateWorker
     ''' <param name="connection"></param>
     Private Sub UpdateMortgageeTo3220(ByVal version As System.Version, ByVal connection As IDbConnection, ByVal transaction As IDbTransaction)
         If (version.Major = 3 AndAlso version.Minor = 220 AndAlso version.Build < 0) Then
-            Dim Update = New ItemList.PersonalPropertyUpdateMortgagee32103To32200
+            Dim Update = New OBVEVO.DBUpdate.ItemList.PersonalPropertyUpdateMortgagee32103To32200
             Update.Update(connection, transaction)
         End If
     End Sub
@@ -1622,7 +1622,7 @@ Public Class DatabaseUpdateWorker
     ''' <param name="connection"></param>
     Private Sub UpdateItemListTo3230(ByVal version As System.Version, ByVal connection As IDbConnection, ByVal transaction As IDbTransaction)
         If (version.Major = 3 AndAlso version.Minor = 230 AndAlso version.Build < 0) Then
-            Dim Update = New ItemList.ItemListTo32300(connection, transaction)
+            Dim Update = New OBVEVO.DBUpdate.ItemList.ItemListTo32300(connection, transaction)
             Dim itemListTo32300Update As String = Update.Update()
             ' An empty result means no item got a location filled in, and no message is shown.
             If (Not String.IsNullOrEmpty(itemListTo32300Update)) Then
@@ -1682,7 +1682,7 @@ Public Class DatabaseUpdateWorker
 
     Private Sub UpdateItemListTo3260(ByVal version As System.Version, ByVal connection As IDbConnection, ByVal transaction As IDbTransaction)
         If (version.Major = 3 AndAlso version.Minor = 260 AndAlso version.Build < 0) Then
-            Dim Update = New ItemList.ItemListTo3260()
+            Dim Update = New OBVEVO.DBUpdate.ItemList.ItemListTo3260()
             Update.Update(connection, transaction)
         End If
     End Sub
