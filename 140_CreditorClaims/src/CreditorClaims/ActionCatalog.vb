@@ -24,9 +24,9 @@ Public Class ActionCatalog
     Public Class ActionDefinitions
         ''' <summary>
         ''' Placeholder with empty name, caption and icon. It is the only definition passing a
-        ''' fourth argument, here Nothing.
+        ''' fourth argument, ActionTypes.Empty, which the toolbars and menus show as a separator.
         ''' </summary>
-        Public Shared EmptyAction As New OBVEVO.UIBase.Action(String.Empty, String.Empty, String.Empty, Nothing)
+        Public Shared EmptyAction As New OBVEVO.UIBase.Action(String.Empty, String.Empty, String.Empty, OBVEVO.UIBase.ActionTypes.Empty)
         Public Shared RefreshAction As New OBVEVO.UIBase.Action(ActionNames.RefreshName, "Обновить", "refresh.gif")
         Public Shared EditGridSettingsAction As New OBVEVO.UIBase.Action(ActionNames.EditGridSettingsName, "Свойства таблицы", "grouping.png")
         Public Shared NewTemplateAction As New OBVEVO.UIBase.Action(ActionNames.NewTemplateName, "Новый шаблон", "new.gif")
