@@ -336,7 +336,7 @@ Namespace CreditorClaims
 
         Public Overrides Function LoadData() As DataTable
             MyBase.LoadContext()
-            Dim n As DeptorDebtsDS = DeptorDebtsBO.GetFiltered(MyBase.ManProcId, "")
+            Dim n As DeptorsDebtDS = DeptorDebtsBO.GetFiltered(MyBase.ManProcId, "")
             Return n.DeptorsDebt
         End Function
 
