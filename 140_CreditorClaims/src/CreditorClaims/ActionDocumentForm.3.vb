@@ -737,7 +737,7 @@ Partial Public Class ActionDocumentForm
 
                             ' Deleted items are skipped. nCounter numbers items consecutively
                             ' across all groups, not per group.
-                            For Each ilRow As ItemListDS.ItemListRow In ilDS.ItemList.Where(Function(row) Not row.IsDeleted())
+                            For Each ilRow As ItemListDS.ItemListRow In ilDS.ItemList.Where(Function(row) row.data_state_id <> DataStateBO.GetDeletedState())
                                 Dim sum As Double = 0
                                 Dim sumPermanent As Double = 0
                                 Dim quantity As Double = 0
