@@ -81,7 +81,7 @@ Partial Public Class FinanalysisPropsForm
         ' Results are written to storage on every change the control raises, whether or not the
         ' dialog is later closed with OK or Cancel.
         GARTARO.Data.CS.FA.BO.Storage.StoreForManProcId(DB.g_Connection, _manprocId, fa)
-        Global.Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, Global.Interop.Datamart.DMStatisticSections.Заполнение_Таблицы_результатов_ФА, Nothing)
+        Global.Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, Global.Interop.Datamart.DMStatisticSections.FormResultsOfFASave, Nothing)
     End Sub
 
     Private ReadOnly Property IsNew() As Boolean
@@ -455,7 +455,7 @@ Partial Public Class FinanalysisPropsForm
                 Return
         End Select
         GenerateDocument(New FAGeneratorNG(Me._manprocId, _managerId, Me._procedureId, _deptorId, FinanalizID), Settings.FINANALIZ_CODE_2)
-        DirectCast(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.Формирование_документа_Анализ_финансового_состояния_юридического_лица, Nothing)
+        DirectCast(OBVEVO.UIBase.AMABaseController.Instance, ManagerProcedureForms.MainController).DoSendStatisticToDatamart(Global.Interop.Datamart.DMStatisticSections.FMSOU, Nothing)
     End Sub
 
     ''' <summary>
