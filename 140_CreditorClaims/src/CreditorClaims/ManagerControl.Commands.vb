@@ -150,7 +150,7 @@ Public Class DebtorsPropertyController : Inherits GridViewBase
     ''' </summary>
     Public Overrides ReadOnly Property ToolbarActions() As OBVEVO.UIBase.Action()
         Get
-            Return New Action() _
+            Return New OBVEVO.UIBase.Action() _
             {
                 Actions2.AddAction,
                 Actions2.DeleteAction
@@ -165,7 +165,7 @@ Public Class DebtorsPropertyController : Inherits GridViewBase
     ''' </summary>
     Public Overrides ReadOnly Property PopupActions() As OBVEVO.UIBase.Action()
         Get
-            Return New Action() _
+            Return New OBVEVO.UIBase.Action() _
             {
                 Actions2.ShowPropertiesAction,
                 Actions2.DeleteAction
