@@ -242,9 +242,9 @@ Namespace ManagerProcedureForms
                     For Each prow As InternalDS.PropsRow In _generationContext.paramCache.Props.Rows
                         If prow.dataname = "data_from_request.recipient" Then
                             ' The sender is kept as written if any entry in
-                            ' RequestSenderCases.dativeCases matches it through IsSenderMatch.
+                            ' RequestDescriptionBuilder.AutoInsurersUnionNames matches it through IsSenderMatch.
                             ' Otherwise it is converted to the dative case.
-                            Dim resultOfCheck = RequestSenderCases.dativeCases.Any(AddressOf IsSenderMatch)
+                            Dim resultOfCheck = App.Tuples.RequestDescriptionBuilder.AutoInsurersUnionNames.Any(AddressOf IsSenderMatch)
 
                             If resultOfCheck Then
                                 prow.value = SelectedMailOut.sender
@@ -282,7 +282,7 @@ Namespace ManagerProcedureForms
                                 End If
                             End If
 
-                            prow.value = MailOutDataHelper.GetRequestedInformation(CInt(SelectedMailOut.type_request), mproIsDeclared, Me.AMAState.IsPhysicalDeptor, requestSentByLegalEntity, cameToShare)
+                            prow.value = InquiryTextBuilder.BuildInquiryText(CInt(SelectedMailOut.type_request), mproIsDeclared, Me.AMAState.IsPhysicalDeptor, requestSentByLegalEntity, cameToShare)
                         End If
                     Next
                 Else
