@@ -450,13 +450,13 @@ Partial Public Class ActionEditForm
                                    New Guid("00002971-0000-0000-0000-000000000000")}.Contains(sonDoc) Then
             ' Needs an existing debtor row for AMAState.DebtorID, since item 0 is read directly.
             Dim _deptor As DeptorDS.DeptorRow = DeptorBO.GetById(AMAState.DebtorID).Deptor.Item(0)
-            Dim _bus As New App.Analytics.Requests.RequestBuilder(AMAState.ProcedureID, AMAState.ProcedureID)
+            Dim _bus As New App.Tuples.RequestDescriptionBuilder(AMAState.ProcedureID, AMAState.ProcedureID)
 
             assport.document_name = "Запрос должнику"
             assport.type_request = CStr(DBCommon.RequestTypeEnum.reguest_from_arbitr)
             assport.include_report = True
-            assport.report_string = _bus.GenerateReportString(DBCommon.RequestTypeEnum.reguest_from_arbitr, String.Empty,
-                                                              String.Empty, App.Analytics.Requests.RequestBuilder.MailOutOption.None, False, False)
+            assport.report_string = _bus.BuildRequestText(DBCommon.RequestTypeEnum.reguest_from_arbitr, String.Empty,
+                                                              String.Empty, App.Tuples.RequestDescriptionBuilder.SpouseRelation.None, False, False)
             assport.sender = StringUtils.FullName(_deptor.first_name, _deptor.middle_name, _deptor.last_name)
             ' The debtor address uses the full form, while the other recipient addresses in this
             ' form use ShortForm.

@@ -342,7 +342,7 @@ Namespace ManagerProcedureForms
                                                                  False,
                                                                  primaryDocument.Document(0).name,
                                                                  PartyKind.Debtor,
-                                                                 App.Analytics.Requests.MailOutOption.None,
+                                                                 App.Tuples.RequestDescriptionBuilder.SpouseRelation.None,
                                                                  Nothing,
                                                                  primaryDocument.Document(0).document_id)
 

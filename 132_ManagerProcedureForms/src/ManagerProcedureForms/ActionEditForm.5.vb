@@ -513,7 +513,7 @@ Namespace ManagerProcedureForms
                     ' document will not carry it.
                     Call Me.ApplyFolderValues(hash2, paramFolders)
                     Dim docDs As OBVEVO.Data.DocumentDS = OBVEVO.Data.BO.DocumentBO.GetById(ItemId)
-                    _tracker.CreateRecipientMailOuts(arContacts, False, False, docDs.Document(0).name, PartyKind.Debtor, App.Analytics.Requests.MailOutOption.None, Nothing, docDs.Document(0).document_id)
+                    _tracker.CreateRecipientMailOuts(arContacts, False, False, docDs.Document(0).name, PartyKind.Debtor, App.Tuples.RequestDescriptionBuilder.SpouseRelation.None, Nothing, docDs.Document(0).document_id)
                 End If
             End If
 
