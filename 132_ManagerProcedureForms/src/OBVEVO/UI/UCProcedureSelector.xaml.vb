@@ -209,7 +209,7 @@ Partial Public Class UCProcedureSelector
                             End If
                         End If
                     Case "ShowProcedureProperty"
-                        Dim frmDeptor = New ManagerProcedureForm(selectedProcedure.ManagerProcedure(0).manproc_id)
+                        Dim frmDeptor = New ManagerProcedureForm(selectedProcedure.ManagerProcedure(0).manproc_id, Nothing)
                         frmDeptor.ShowDialog(AMABaseController.Instance.View)
                     Case "PrepareFedresursMessage"
                         Dim ctr As MainController = CType(AMABaseController.Instance, MainController)
