@@ -21,7 +21,7 @@ Namespace Hashing
       ''' after the loop.
       ''' </summary>
       Public Shared Sub ExportAllReports()
-         Dim ManagerProcedureList As ManagerProcedureDS = ManagerProcedureBO.GetAll(Nothing)
+         Dim ManagerProcedureList As ManagerProcedureDS = ManagerProcedureBO.GetAll(CType(Nothing, IDbConnection))
 
          For Each row As ManagerProcedureDS.ManagerProcedureRow In ManagerProcedureList.ManagerProcedure
             ' Physical-person procedures use the personal report model and schema; all others use

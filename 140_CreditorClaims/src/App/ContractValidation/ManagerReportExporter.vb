@@ -19,7 +19,7 @@ Public Class ManagerReportExporter
     ''' once. Physical-person procedures use the personal report model.
     ''' </summary>
     Public Shared Sub ExportAll()
-        Dim procedures As ManagerProcedureDS = ManagerProcedureBO.GetAll(Nothing)
+        Dim procedures As ManagerProcedureDS = ManagerProcedureBO.GetAll(CType(Nothing, IDbConnection))
         For Each row As ManagerProcedureDS.ManagerProcedureRow In procedures.ManagerProcedure
             If OBVEVO.Data.DBCommon.ProcedureForPhysical(row.procedure_id) Then
                 ExportPersonalProcedure(row, False)
