@@ -81,8 +81,8 @@ Partial Public Class CreditorsNotificationForm
                     ' the unscaled image is kept next to the size.
                     Dim proportionalSize As Size = _
                         GeneratorUtil.ProportionalScaleImage _
-                        (Image:=mainPageImage, MaxWidth:=maxImageWidth,
-                        MaxHeight:=maxImageHeight)
+                        (image:=mainPageImage, width:=maxImageWidth,
+                        height:=maxImageHeight)
                     _imageDictionary.Add("manager_sign.png", New ImageWithSizeInfo With
                                          {
                                                 .Image = mainPageImage,
