@@ -87,7 +87,7 @@ Partial Public Class AccountTransactionForm
                 lblSubcategory.Text = "Цель перевода:"
                 lblSubcategory.Visible = True
                 listDebit.Visible = True
-                listDebit.Init(Lookup.LFilters.CategoriesDebits)
+                listDebit.Init(Lookup.LFilters.CategoriesDebits, False, String.Empty, New String() {}, False, -1)
 
                 lblDebtorAccountTarget.Visible = True
                 cmbDebtorAccountTarget.Visible = True
@@ -502,7 +502,7 @@ Partial Public Class AccountTransactionForm
                     cmbCategory.DataSource =
                         accountCategories2.AccountCategory.Select(Function(i) i.name_outcome).OrderBy(Function(i) i)
 
-                    listDebit.Init(Lookup.LFilters.CategoriesDebits)
+                    listDebit.Init(Lookup.LFilters.CategoriesDebits, False, String.Empty, New String() {}, False, -1)
                     If TransactionRow.Isoutcome_is_confirmedNull Then
                         cbIsConfirmed.Checked = True
                     Else

@@ -174,7 +174,7 @@ Partial Public Class AccountTransactionForm
     Private Sub RefreshClaimQueue(ByVal comboBox As ComboBox, ByVal e As System.EventArgs)
         ' BeginInvoke posts the reset to the message queue, so it runs after this handler has
         ' finished reading the current selection.
-        BeginInvoke(New Action(AddressOf ResetClaimsSelection))
+        BeginInvoke(New System.Action(AddressOf ResetClaimsSelection))
         ' Reads cmbCurClaimsQueue using the sender's index, so the sender must have a selection
         ' (index other than -1).
         Dim queueName As String = cmbCurClaimsQueue.Items(comboBox.SelectedIndex).ToString

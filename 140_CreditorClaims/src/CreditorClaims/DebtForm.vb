@@ -89,7 +89,7 @@ Public Class DebtForm
             AddHandler wbMimelioAnalyticData.Document.ContextMenuShowing, AddressOf DefaultContextMenu      
         End If
 
-        linkDebitor.Init(New LookupSettings("Выбор дебитора", LSuiteFilters.CC))
+        linkDebitor.Init(New LookupSettings("Выбор дебитора", LSuiteFilters.CC), False)
 
         ' FleshView reads debtRow, so the row must be loaded or created first.
         InitializeDebt()

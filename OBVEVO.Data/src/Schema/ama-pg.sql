@@ -1992,3 +1992,9 @@ CREATE TABLE MassRegister (
     appointment text,
     item_id uuid
 );
+
+-- apph6
+-- An account category has its own name in the expense list (name_outcome), beside the income name.
+ALTER TABLE AccountCategory ADD COLUMN IF NOT EXISTS name_outcome text;
+-- The manager's photo is stored as image bytes (JPEG), as the manager's form writes it and the main window reads it.
+ALTER TABLE Manager ALTER COLUMN foto_image TYPE bytea USING foto_image::bytea;

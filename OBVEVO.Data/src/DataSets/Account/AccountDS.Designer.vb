@@ -1867,6 +1867,8 @@ Partial Public Class AccountDS
         
         Private columnname_income As System.Data.DataColumn
         
+        Private columnname_outcome As System.Data.DataColumn
+        
         Private columnname_read As System.Data.DataColumn
         
         Public Sub New()
@@ -1928,6 +1930,12 @@ Partial Public Class AccountDS
             End Get
         End Property
         
+        Public ReadOnly Property name_outcomeColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnname_outcome
+            End Get
+        End Property
+        
         Public ReadOnly Property name_readColumn() As System.Data.DataColumn
             Get
                 Return Me.columnname_read
@@ -1973,6 +1981,7 @@ Partial Public Class AccountDS
             Me.columncategory_name = Me.Columns("category_name")
             Me.columnname = Me.Columns("name")
             Me.columnname_income = Me.Columns("name_income")
+            Me.columnname_outcome = Me.Columns("name_outcome")
             Me.columnname_read = Me.Columns("name_read")
         End Sub
         
@@ -1987,6 +1996,8 @@ Partial Public Class AccountDS
             Me.Columns.Add(Me.columnname_income)
             Me.columnname_read = New System.Data.DataColumn("name_read", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnname_read)
+            Me.columnname_outcome = New System.Data.DataColumn("name_outcome", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnname_outcome)
         End Sub
         
         Public Function NewAccountCategoryRow() As AccountCategoryRow
@@ -2096,6 +2107,18 @@ Partial Public Class AccountDS
                 Me(Me.tableAccountCategory.name_incomeColumn) = value
             End Set
         End Property
+        Public Property name_outcome() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccountCategory.name_outcomeColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccountCategory.name_outcomeColumn) = value
+            End Set
+        End Property
         
         Public Property name_read() As String
             Get
@@ -2140,6 +2163,14 @@ Partial Public Class AccountDS
         
         Public Sub Setname_incomeNull()
             Me(Me.tableAccountCategory.name_incomeColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isname_outcomeNull() As Boolean
+            Return Me.IsNull(Me.tableAccountCategory.name_outcomeColumn)
+        End Function
+        
+        Public Sub Setname_outcomeNull()
+            Me(Me.tableAccountCategory.name_outcomeColumn) = System.Convert.DBNull
         End Sub
         
         Public Function Isname_readNull() As Boolean

@@ -861,7 +861,7 @@ Partial Public Class ManagerDS
                     ByVal fax As String,  _
                     ByVal filestorage As String,  _
                     ByVal firstname As String,  _
-                    ByVal foto_image As String,  _
+                    ByVal foto_image() As Byte,  _
                     ByVal galtenor_domain As String,  _
                     ByVal galtenor_email As String,  _
                     ByVal galtenor_password As String,  _
@@ -1070,7 +1070,7 @@ Partial Public Class ManagerDS
             Me.Columns.Add(Me.columnfilestorage)
             Me.columnfirstname = New System.Data.DataColumn("firstname", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnfirstname)
-            Me.columnfoto_image = New System.Data.DataColumn("foto_image", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.columnfoto_image = New System.Data.DataColumn("foto_image", GetType(Byte()), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnfoto_image)
             Me.columngaltenor_domain = New System.Data.DataColumn("galtenor_domain", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columngaltenor_domain)
@@ -1653,10 +1653,10 @@ Partial Public Class ManagerDS
             End Set
         End Property
         
-        Public Property foto_image() As String
+        Public Property foto_image() As Byte()
             Get
                 Try 
-                    Return CType(Me(Me.tableManager.foto_imageColumn),String)
+                    Return CType(Me(Me.tableManager.foto_imageColumn),Byte())
                 Catch e As System.InvalidCastException
                     Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
                 End Try
