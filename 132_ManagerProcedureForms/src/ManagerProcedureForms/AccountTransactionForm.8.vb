@@ -589,7 +589,7 @@ Partial Public Class AccountTransactionForm
 
     Private Sub OnAddAttachmentClicked(sender As Object, e As EventArgs) Handles lblAdd.Click
         'Проверка уровня доступа
-        Dim addedFiles As List(Of IO.FileInfo)
+        Dim addedFiles As List(Of String)
 
         Try
 
@@ -611,9 +611,8 @@ Partial Public Class AccountTransactionForm
 
         If addedFiles.Count > 0 Then
             BindAttachedFiles()
-            ' Find matches by reference, so the newly added entry is selected only if the rebound
-            ' list holds the same FileInfo objects that AddAttachedFile returned.
-            lbAttachedFiles.SelectedItem = _attachedFile.FileList.Find(Function(x) x Is addedFiles(0))
+            ' AddAttachedFile returns the picked file names; the entry with the first name is selected.
+            lbAttachedFiles.SelectedItem = _attachedFile.FileList.Find(Function(x) x.Name = addedFiles(0))
         End If
     End Sub
 

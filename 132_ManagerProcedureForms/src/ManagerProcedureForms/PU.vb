@@ -104,7 +104,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Function EditProcedure(manProcId As Guid) As ManagerProcedureDS.ManagerProcedureRow Implements IModuleRosaBridge.EditProcedure
-            Using ef = New ManagerProcedureForm(manProcId, Nothing)
+            Using ef = New ManagerProcedureForm(manProcId)
                 If ef.ShowDialog(CurrOwner) = DialogResult.OK Then Return ef.ManagerProcedurePropsRow
             End Using
             Return Nothing

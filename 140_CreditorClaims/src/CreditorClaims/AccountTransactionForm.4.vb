@@ -99,7 +99,7 @@ Partial Public Class AccountTransactionForm
 
       Dim deptorRow As DeptorDS.DeptorRow = dsDeptor.Deptor(0)
 
-      dependentsText = dependentNotifyTextBuilder.GetText(deptorRow.deptor_id, deptorRow.json)
+      dependentsText = dependentNotifyTextBuilder.GetText(New GARTARO.Debtor.Main.DebtorFamily.Data.DebtorFamilyDAO(DB.g_Connection).GetDependentsByDebtorId(deptorRow.deptor_id, Nothing))
 
       If String.IsNullOrEmpty(dependentsText) Then
          Return
