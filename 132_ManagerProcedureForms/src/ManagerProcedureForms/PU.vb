@@ -104,7 +104,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Function EditProcedure(manProcId As Guid) As ManagerProcedureDS.ManagerProcedureRow Implements IModuleRosaBridge.EditProcedure
-            Using ef = New ManagerProcedureForm(manProcId)
+            Using ef = New ManagerProcedureForm(manProcId, CType(Nothing, ManagerProcedureForm.SettingFlagsState))
                 If ef.ShowDialog(CurrOwner) = DialogResult.OK Then Return ef.ManagerProcedurePropsRow
             End Using
             Return Nothing

@@ -232,8 +232,8 @@ Partial Public Class AccountTransactionForm
 
     Private Sub OnTransferTypeChanged(sender As Object, e As EventArgs)
         UpdateAutoBasingInfo()
-        ' A transfer type change also refreshes the claim rows for transfer accounts.
-        UpdateClaimRows(AccountKind.Transfer)
+        ' The transfer type is the category box, so its change syncs the claim's category.
+        UpdateClaimRows(AccountKind.TransactionCategory)
     End Sub
 
     Private Sub UpdateAutoBasingInfo()

@@ -90,7 +90,7 @@ Partial Public Class UCTopProcedureItem
 
                     Case "ShowProcedureProperty"
                         'Диалог свойств процедуры
-                        Dim x As New ManagerProcedureForm(managerProcedureDS.ManagerProcedure.Item(0).manproc_id)
+                        Dim x As New ManagerProcedureForm(managerProcedureDS.ManagerProcedure.Item(0).manproc_id, CType(Nothing, ManagerProcedureForm.SettingFlagsState))
                         x.ShowDialog(DirectCast(AMABaseController.Instance.View, System.Windows.Forms.IWin32Window))
 
                     Case "PrepareFedresursMessage"
