@@ -87,7 +87,7 @@ Public Class AnalyticsController
         Get
 
             Return New Action() _
-               {PrintActionGroup.ActionPrint}
+               {ActionDefinitions.PrintAction}
 
         End Get
 

@@ -211,8 +211,8 @@ Public Class NewVehicleDialog
 
         Cursor = Cursors.WaitCursor
 
-        Dim manproc As ManagerProcedureInfoDS = ManagerProcedureBO.GetByManProcId(controlDificationId)
-        Dim deptor As DeptorInfoDS = DeptorBO.GetById(manproc.ManagerProcedure(0).deptor_id)
+        Dim manproc As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(controlDificationId)
+        Dim deptor As DeptorDS = DeptorBO.GetById(manproc.ManagerProcedure(0).deptor_id)
 
         If DeptorBO.IsPhysical(deptor.Deptor(0)) Then
 
@@ -244,8 +244,8 @@ Public Class NewVehicleDialog
 
     Private Sub btnContinue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnContinue.Click
 
-        Dim manproc As ManagerProcedureInfoDS = ManagerProcedureBO.GetByManProcId(controlDificationId)
-        Dim deptor As DeptorInfoDS = DeptorBO.GetById(manproc.ManagerProcedure(0).deptor_id)
+        Dim manproc As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(controlDificationId)
+        Dim deptor As DeptorDS = DeptorBO.GetById(manproc.ManagerProcedure(0).deptor_id)
 
         ' The branch depends on the debtor record loaded from the database. It does not use
         ' AMAState.IsPhysicalDeptor, which only controls validation and the number field.

@@ -84,7 +84,7 @@ Namespace CreditorClaims
         ''' </summary>
         Public Function EdiReceiver(Optional receiverContactId As Guid? = Nothing) As PaymentReceiver Implements IReceivingPaymentsBridge.EdiReceiver
             Dim receiverForm = If(receiverContactId.HasValue, New ContactEditForm(receiverContactId.Value),
-                                                              New ContactEditForm(Creditor))
+                                                              New ContactEditForm(DBCommon.ContactType.Person))
             If receiverForm.ShowDialog(_ownerWindow) = DialogResult.OK Then
                 Return DebtorAccountHelper.ConstructPaymentReceiver(receiverForm.ContactCache.Contact.FirstOrDefault)
             End If
