@@ -1996,5 +1996,7 @@ CREATE TABLE MassRegister (
 -- apph6
 -- An account category has its own name in the expense list (name_outcome), beside the income name.
 ALTER TABLE AccountCategory ADD COLUMN IF NOT EXISTS name_outcome text;
+-- A procedure's deposit actions are finished, as the deposit form's check box sets it beside info_about_deposit.
+ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS is_deposit_actions_finished boolean;
 -- The manager's photo is stored as image bytes (JPEG), as the manager's form writes it and the main window reads it.
 ALTER TABLE Manager ALTER COLUMN foto_image TYPE bytea USING foto_image::bytea;

@@ -245,6 +245,8 @@ Partial Public Class ManagerProcedureDS
         
         Private columnis_iomanager As System.Data.DataColumn
         
+        Private columnis_deposit_actions_finished As System.Data.DataColumn
+        
         Private columnjson_biddings As System.Data.DataColumn
         
         Private columnjudge_name As System.Data.DataColumn
@@ -611,6 +613,12 @@ Partial Public Class ManagerProcedureDS
         Public ReadOnly Property is_iomanagerColumn() As System.Data.DataColumn
             Get
                 Return Me.columnis_iomanager
+            End Get
+        End Property
+        
+        Public ReadOnly Property is_deposit_actions_finishedColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnis_deposit_actions_finished
             End Get
         End Property
         
@@ -1061,6 +1069,7 @@ Partial Public Class ManagerProcedureDS
             Me.columninfo_about_deposit = Me.Columns("info_about_deposit")
             Me.columninventory_data = Me.Columns("inventory_data")
             Me.columnis_iomanager = Me.Columns("is_iomanager")
+            Me.columnis_deposit_actions_finished = Me.Columns("is_deposit_actions_finished")
             Me.columnjson_biddings = Me.Columns("json_biddings")
             Me.columnjudge_name = Me.Columns("judge_name")
             Me.columnm_firstname = Me.Columns("m_firstname")
@@ -1283,6 +1292,8 @@ Partial Public Class ManagerProcedureDS
             Me.Columns.Add(Me.columnverdict_id)
             Me.columnworker_assembly_id = New System.Data.DataColumn("worker_assembly_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnworker_assembly_id)
+            Me.columnis_deposit_actions_finished = New System.Data.DataColumn("is_deposit_actions_finished", GetType(Boolean), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnis_deposit_actions_finished)
             Me.columnattached_report_docs = New System.Data.DataColumn("attached_report_docs", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnattached_report_docs)
             Me.Constraints.Add(New System.Data.UniqueConstraint("ManagerProcedure_PK", New System.Data.DataColumn() {Me.columnmanproc_id}, true))
@@ -1859,6 +1870,18 @@ Partial Public Class ManagerProcedureDS
             End Get
             Set
                 Me(Me.tableManagerProcedure.is_iomanagerColumn) = value
+            End Set
+        End Property
+        Public Property is_deposit_actions_finished() As Boolean
+            Get
+                Try 
+                    Return CType(Me(Me.tableManagerProcedure.is_deposit_actions_finishedColumn),Boolean)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableManagerProcedure.is_deposit_actions_finishedColumn) = value
             End Set
         End Property
         
@@ -2783,6 +2806,14 @@ Partial Public Class ManagerProcedureDS
         
         Public Sub Setis_iomanagerNull()
             Me(Me.tableManagerProcedure.is_iomanagerColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isis_deposit_actions_finishedNull() As Boolean
+            Return Me.IsNull(Me.tableManagerProcedure.is_deposit_actions_finishedColumn)
+        End Function
+        
+        Public Sub Setis_deposit_actions_finishedNull()
+            Me(Me.tableManagerProcedure.is_deposit_actions_finishedColumn) = System.Convert.DBNull
         End Sub
         
         Public Function Isjson_biddingsNull() As Boolean
