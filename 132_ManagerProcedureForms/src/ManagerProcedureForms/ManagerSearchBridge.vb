@@ -646,7 +646,7 @@ Namespace ManagerProcedureForms
 
 		''' <summary>
 		''' The first call starts a contract and stores _idTrial. While _idTrial is set, later calls
-		''' resend the code for the same request instead. A License error shows the message with a
+		''' resend the code for the same request instead. An OperationFailed error shows the message with a
 		''' support link and keeps the form open. Any other error shows the generic text and closes
 		''' the form.
 		''' </summary>
@@ -676,7 +676,7 @@ Namespace ManagerProcedureForms
 			Dim result As RaltResult = startDelegate.EndInvoke(asyncResult)
 
 			If Not result.IsSuccess Then
-				If result.ErrorType = RaltAPIErrors.License Then
+				If result.ErrorType = RaltAPIErrors.OperationFailed Then
 					Me.ShowError(result.Message)
 				Else
 					Me.ShowRegistrationError()
@@ -757,7 +757,7 @@ Namespace ManagerProcedureForms
 			Dim result As RaltResult = regDelegate.EndInvoke(asyncResult)
 
 			If Not result.IsSuccess Then
-				If result.ErrorType = RaltAPIErrors.License Then
+				If result.ErrorType = RaltAPIErrors.OperationFailed Then
 					Me.ShowError(result.Message)
 				Else
 					Me.ShowRegistrationError()
@@ -774,8 +774,8 @@ Namespace ManagerProcedureForms
 		End Function
 
 		''' <summary>
-		''' Only an EmailFormat error keeps the form open and returns False. Every other outcome,
-		''' including a License error after its message, closes the form and returns True.
+		''' Only a NotValidClientRequest error keeps the form open and returns False. Every other outcome,
+		''' including an OperationFailed error after its message, closes the form and returns True.
 		''' </summary>
 		Public Function ContractRegEmail(ByVal email As String) As Boolean Implements IBridgeManagerSearch.ContractRegEmail
 			Dim emailDelegate As New ContractRegEmailDelegate(AddressOf Me.RequestContractRegEmail)
@@ -792,9 +792,9 @@ Namespace ManagerProcedureForms
 
 			Dim result As RaltResult = emailDelegate.EndInvoke(asyncResult)
 
-			If result.ErrorType = RaltAPIErrors.License Then
+			If result.ErrorType = RaltAPIErrors.OperationFailed Then
 				Me.ShowError(result.Message)
-			ElseIf result.ErrorType = RaltAPIErrors.EmailFormat Then
+			ElseIf result.ErrorType = RaltAPIErrors.NotValidClientRequest Then
 				Alert.Warning(_form, "Адрес электронной почты не соответствует формату.")
 				Return False
 			End If
@@ -829,7 +829,7 @@ Namespace ManagerProcedureForms
 				Application.DoEvents()
 			End While
 			Dim result As RaltResult = confirmDelegate.EndInvoke(asyncResult)
-			If result.ErrorType = RaltAPIErrors.License Then
+			If result.ErrorType = RaltAPIErrors.OperationFailed Then
 				Me.ShowError(result.Message)
 				_hidePictureBoxHandler.Invoke()
 				Return False

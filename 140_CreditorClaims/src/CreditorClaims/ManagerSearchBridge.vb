@@ -669,7 +669,7 @@ Public Class ManagerSearchBridge
         If Not eEfrsbSetting.IsSuccess Then
             ' Feedback errors show the server's text and keep the form open. Any other failure
             ' shows the generic error and closes the form.
-            If eEfrsbSetting.ErrorType = RaltAPIErrors.ErrorWithFeedback Then
+            If eEfrsbSetting.ErrorType = RaltAPIErrors.OperationFailed Then
                 ErrorProcess(eEfrsbSetting.Message)
             Else
                 ShowRegistrationError()
@@ -761,7 +761,7 @@ Public Class ManagerSearchBridge
 
         Dim eEfrsbSetting As RaltResult = _lwp.EndInvoke(ash)
         If Not eEfrsbSetting.IsSuccess Then
-            If eEfrsbSetting.ErrorType = RaltAPIErrors.ErrorWithFeedback Then
+            If eEfrsbSetting.ErrorType = RaltAPIErrors.OperationFailed Then
                 ErrorProcess(eEfrsbSetting.Message)
             Else
                 ShowRegistrationError()
@@ -794,9 +794,9 @@ Public Class ManagerSearchBridge
 
         ' Only a malformed e-mail returns False. A feedback error is shown, and the form still
         ' closes with True.
-        If eEfrsbSettingResult.ErrorType = RaltAPIErrors.ErrorWithFeedback Then
+        If eEfrsbSettingResult.ErrorType = RaltAPIErrors.OperationFailed Then
             ErrorProcess(eEfrsbSettingResult.Message)
-        ElseIf eEfrsbSettingResult.ErrorType = RaltAPIErrors.EmailString Then
+        ElseIf eEfrsbSettingResult.ErrorType = RaltAPIErrors.NotValidClientRequest Then
             Alert.Warning(_form, "Адрес электронной почты не соответствует формату.")
             Return False
         End If
@@ -836,7 +836,7 @@ Public Class ManagerSearchBridge
 
         Dim eEfrsbSettingResult = _lwp.EndInvoke(ash)
 
-        If eEfrsbSettingResult.ErrorType = RaltAPIErrors.ErrorWithFeedback Then
+        If eEfrsbSettingResult.ErrorType = RaltAPIErrors.OperationFailed Then
             Dim message = PrepareErrorMessage(eEfrsbSettingResult.Message)
             ErrorProcess(message)
             _hidePictureBoxCallback.Invoke()
