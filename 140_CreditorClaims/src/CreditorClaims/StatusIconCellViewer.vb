@@ -10,7 +10,7 @@ Public Class StatusIconCellViewer
         Dim originX As Integer, originY As Integer
         Dim selectedBrush = New SolidBrush(cell.ForeColor)
         ' The cell text is mapped to a StatusRequest value to choose the icon.
-        Dim resultCode As OBVEVO.UIBase.StatusRequest = CodeAndDescriptionAttribute.GetValueByCode(GetType(OBVEVO.UIBase.StatusRequest), cell.Value.ToString())
+        Dim resultCode As OBVEVO.Data.StatusRequest = CodeAndDescriptionAttribute.GetValueByCode(GetType(OBVEVO.Data.StatusRequest), cell.Value.ToString())
         Dim w = cell.ParentColumn.Width
         Dim h = cell.ParentRow.Height
         ' Centres an icon taken as 10 px wide. VB rounds the half to even: a column of 51 gives
@@ -26,11 +26,11 @@ Public Class StatusIconCellViewer
         End If
 
         Select Case resultCode
-            Case OBVEVO.UIBase.StatusRequest.NotFound
+            Case OBVEVO.Data.StatusRequest.Error
                 e.Graphics.DrawImage(OBVEVO.UIBase.IconList.GetImage("NotFound.png"), originX, originY)
-            Case OBVEVO.UIBase.StatusRequest.NotReady
+            Case OBVEVO.Data.StatusRequest.InProcess
                 e.Graphics.DrawImage(OBVEVO.UIBase.IconList.GetImage("Processing.png"), originX, originY)
-            Case OBVEVO.UIBase.StatusRequest.Ready
+            Case OBVEVO.Data.StatusRequest.Done
                 e.Graphics.DrawImage(OBVEVO.UIBase.IconList.GetImage("Success.png"), originX, originY)
             ' Any other status draws nothing, leaving the cell blank.
             Case Else
