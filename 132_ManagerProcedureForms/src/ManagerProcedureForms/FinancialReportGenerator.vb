@@ -429,8 +429,8 @@ Public Class FinancialReportGenerator
             Dim spousesFromList As IList(Of DebtorFamilyModel) = dfdao.GetSpousesFromList(debtorFamilyMembers)
             Dim dependentsFromList As IList(Of DebtorFamilyModel) = dfdao.GetDependentsFromList(debtorFamilyMembers)
             '### map from Domain to Model for report
-            Dim spouses As IList(Of Spouse.Spouse) = New GARTARO.Debtor.Main.DebtorFamily.Helpers.SpouseAdapter(debtor.deptor_id).MapToSpouseList(spousesFromList)
-            Dim dependents As IList(Of Dependent.Dependent) = New GARTARO.Debtor.Main.DebtorFamily.Helpers.DependentAdapter(debtor.deptor_id).MapToDependentList(dependentsFromList)
+            Dim spouses As IList(Of OBVEVO.Domain.DebtorFamily.Spouse.Spouse) = New GARTARO.Debtor.Main.DebtorFamily.Helpers.SpouseAdapter(debtor.deptor_id).MapToSpouseList(spousesFromList)
+            Dim dependents As IList(Of OBVEVO.Domain.DebtorFamily.Dependent.Dependent) = New GARTARO.Debtor.Main.DebtorFamily.Helpers.DependentAdapter(debtor.deptor_id).MapToDependentList(dependentsFromList)
             debtorInfo.Spouses = spouses
             debtorInfo.Dependents = dependents
 
