@@ -130,7 +130,7 @@ Partial Public Class ManagerProcedureForm
                     End If
                 End Using
             Else
-                Using f As New ContinueDatesDialogAlt(messs)
+                Using f As New ProcedureContinueHistoryForm2(messs)
                     Dim test As String = f.Text
                     Dim lName As String = row.d_name
                     Dim PsName As String = row.p_shortname
