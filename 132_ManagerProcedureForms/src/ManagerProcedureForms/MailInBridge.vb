@@ -9,7 +9,7 @@ Namespace ManagerProcedureForms
 
             ' Returns the saved row only when the dialog ends with OK, and Nothing otherwise. A
             ' Nothing owner shows the dialog unowned.
-            Dim f1 = New MailOutProps.FormMailIn(sonDoc, DocType, ownerID, Nothing, False)
+            Dim f1 = New MailRegistryForms.MailInPropsForm(sonDoc, DocType, ownerID, Nothing, False)
             If f1.ShowDialog(owner) = DialogResult.OK Then
                 Return f1.MailInRow
             Else

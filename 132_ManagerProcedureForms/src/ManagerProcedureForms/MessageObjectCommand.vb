@@ -257,7 +257,7 @@ Namespace ManagerProcedureForms
                 manProcId = MailOtherRow.manproc_id
                 If Not MailOtherRow.IsauthorNull Then authorId = MailOtherRow.author
             End If
-            Dim mailOtherForm As New MailOutProps.MailOtherPropsForm(manProcId, mailId, mailType, authorId, False)
+            Dim mailOtherForm As New MailRegistryForms.MailPropertiesForm(manProcId, mailId, mailType, authorId, False)
             mailOtherForm.ShowDialog(_mainForm)
         End Sub
 
