@@ -66,16 +66,16 @@ Namespace ManagerProcedureForms
       ' Bankruptcy, recovery and sanation procedures use the special appeal form. All other
       ' procedures use the general one.
       If IsRecoveryMode OrElse IsSanationMode OrElse IsBankruptcyMode Then
-        Dim defForm As New SpecialAppealForm(iReadonly, Nothing)
+        Dim defForm As New ArbitrationAppealForm(iReadonly, Nothing)
         If defForm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-          _appealItems.Add(defForm.newAppeal)
+          _appealItems.Add(defForm.Appeal)
           defForm.Close()
           RefreshAppealsList()
         End If
       Else
-        Dim frm5 As New AppealForm(iReadonly, Nothing)
+        Dim frm5 As New AppealEditForm(iReadonly, Nothing)
         If frm5.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-          _appealItems.Add(frm5.Icreditor_list)
+          _appealItems.Add(frm5.CurrentAppeal)
           frm5.Close()
           RefreshAppealsList()
         End If
@@ -98,16 +98,16 @@ Namespace ManagerProcedureForms
       End Try
 
       If IsRecoveryMode OrElse IsSanationMode OrElse IsBankruptcyMode Then
-        Dim defForm As New SpecialAppealForm(iReadonly, _appealItems(assport))
+        Dim defForm As New ArbitrationAppealForm(iReadonly, _appealItems(assport))
         If defForm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-          _appealItems(assport) = defForm.newAppeal
+          _appealItems(assport) = defForm.Appeal
           defForm.Close()
           RefreshAppealsList()
         End If
       Else
-        Dim frm5 As New AppealForm(iReadonly, _appealItems(assport))
+        Dim frm5 As New AppealEditForm(iReadonly, _appealItems(assport))
         If frm5.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-          _appealItems(assport) = frm5.Icreditor_list
+          _appealItems(assport) = frm5.CurrentAppeal
           frm5.Close()
           RefreshAppealsList()
         End If
@@ -135,11 +135,11 @@ Namespace ManagerProcedureForms
       End Try
 
       Dim onReadOnly As Boolean = False
-      Dim onByConfig As New MeasureForm(_procedureTypeId, onReadOnly, Nothing)
+      Dim onByConfig As New PropertyMeasureForm(_procedureTypeId, onReadOnly, Nothing)
       If onByConfig.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
         ' A new measure is added to the binding source first. RefreshMeasureList then serializes
         ' it into the procedure row.
-        MeasureBindingSource.Add(onByConfig.mi)
+        MeasureBindingSource.Add(onByConfig._measureInfo)
         RefreshMeasureList()
 
         onByConfig.Close()
@@ -164,7 +164,7 @@ Namespace ManagerProcedureForms
         _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
       End Try
       ' Without update rights the form still opens, but in read-only mode.
-      Dim onByConfig2 As New MeasureForm(_procedureTypeId, onReadOnly, onByConfig)
+      Dim onByConfig2 As New PropertyMeasureForm(_procedureTypeId, onReadOnly, onByConfig)
       If onByConfig2.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
         RefreshMeasureList()
         Call UpdateFields()
@@ -210,7 +210,7 @@ Namespace ManagerProcedureForms
 
       ' The order is by description, then by date. The same order is used in UpdateFields and
       ' LoadFromString, so numbering stays consistent.
-      _measureItems = _measureItems.OrderBy(Function(obj) obj.ОписаниеМеры).ThenBy(Function(obj) obj.ДатаПринятойМеры).ToList
+      _measureItems = _measureItems.OrderBy(Function(obj) obj.ВидМеры).ThenBy(Function(obj) obj.ДатаПринятойМеры).ToList
       _procedureDataSet.ManagerProcedure(0).measure = (New System.Web.Script.Serialization.JavaScriptSerializer).Serialize(ToDataMeasureInfos(_measureItems))
     End Sub
 
@@ -278,7 +278,7 @@ Namespace ManagerProcedureForms
       ' The binding source is cleared before the queued adds run. Without this, items would appear
       ' twice.
       MeasureBindingSource.Clear()
-      _measureItems = _measureItems.OrderBy(Function(obj) obj.ОписаниеМеры).ThenBy(Function(obj) obj.ДатаПринятойМеры).ToList
+      _measureItems = _measureItems.OrderBy(Function(obj) obj.ВидМеры).ThenBy(Function(obj) obj.ДатаПринятойМеры).ToList
 
       Dim iNumber As Integer = 1
       For Each m In _measureItems
@@ -313,7 +313,7 @@ Namespace ManagerProcedureForms
         ' The letter measures are rebuilt here, numbered after the saved count.
         LoadAllMeasures(_measureItems.Count)
         MeasureBindingSource.Clear()
-        _measureItems = _measureItems.OrderBy(Function(obj) obj.ОписаниеМеры).ThenBy(Function(obj) obj.ДатаПринятойМеры).ToList
+        _measureItems = _measureItems.OrderBy(Function(obj) obj.ВидМеры).ThenBy(Function(obj) obj.ДатаПринятойМеры).ToList
 
         For i As Integer = 0 To _measureItems.Count - 1
           _measureItems(i).Номер = i + 1
