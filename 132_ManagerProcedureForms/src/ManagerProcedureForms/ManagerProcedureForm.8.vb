@@ -208,7 +208,7 @@ Namespace ManagerProcedureForms
         End If
       Next
 
-      ' The order is by description, then by date. The same order is used in UpdateFields and
+      ' The order is by kind, then by date. The same order is used in UpdateFields and
       ' LoadFromString, so numbering stays consistent.
       _measureItems = _measureItems.OrderBy(Function(obj) obj.ВидМеры).ThenBy(Function(obj) obj.ДатаПринятойМеры).ToList
       _procedureDataSet.ManagerProcedure(0).measure = (New System.Web.Script.Serialization.JavaScriptSerializer).Serialize(ToDataMeasureInfos(_measureItems))
@@ -239,7 +239,7 @@ Namespace ManagerProcedureForms
         _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
       End Try
 
-      Dim wndEMR As New MailOutProps.MailOutMeasureForm(ManProcId, Guid.Empty, WorkspaceState.CurrentUser.Id, mmr, False)
+      Dim wndEMR As New MailRegistryForms.MailInPropsForm(ManProcId, Guid.Empty, WorkspaceState.CurrentUser.Id, mmr, False)
       If wndEMR.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
         ' The measure list is reloaded from the saved JSON before the fields are rebuilt.
         LoadFromString(_procedureDataSet.ManagerProcedure(0).measure)
@@ -248,7 +248,7 @@ Namespace ManagerProcedureForms
     End Sub
 
     Private Sub OpenFormEfimerOnProcStep(measureid As Guid)
-      Dim wndEMR As New MailOutProps.MailOutMeasureForm(ManProcId, measureid, WorkspaceState.CurrentUser.Id, Nothing, False)
+      Dim wndEMR As New MailRegistryForms.MailInPropsForm(ManProcId, measureid, WorkspaceState.CurrentUser.Id, Nothing, False)
       If wndEMR.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
         Call UpdateFields()
       End If
