@@ -60,10 +60,10 @@ Namespace ManagerProcedureForms
             End Try
 
             Dim moveData As ManProcMoveProcedure = Nothing
-            Dim frm As MoveProcedure
+            Dim frm As MoveProcedureForm
             Dim dr As DialogResult = DialogResult.None
 
-            frm = New MoveProcedure(_manProcId)
+            frm = New MoveProcedureForm(_manProcId)
             Using frm
                 dr = frm.ShowDialog(Me)
                 ' Read inside Using, before the dialog is disposed.
