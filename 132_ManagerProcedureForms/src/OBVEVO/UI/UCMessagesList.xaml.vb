@@ -30,7 +30,7 @@ Partial Public Class UCMessagesList
     End Sub
 
     Private Sub btnSettings_Click(sender As Object, e As RoutedEventArgs)
-        Dim frmSetting As New SettingsWindow
+        Dim frmSetting As New CreditorClaims.MessageSettingsForm
         frmSetting.ShowDialog()
     End Sub
 
