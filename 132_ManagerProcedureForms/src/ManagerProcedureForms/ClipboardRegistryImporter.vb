@@ -264,7 +264,7 @@ Namespace ManagerProcedureForms
 
             StringUtils.GetFullAndShortCourt(padezhContact, fullCourtName, shortCourtName)
 
-            Return CType(IIf(procedure.beginFoundation <> DateFoundationTypeRow.Решение, "Определение ", "Решение "), String) & shortCourtName & " по делу № " & procedure.verdict_id
+            Return CType(IIf(procedure.beginFoundation <> OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Solution, "Определение ", "Решение "), String) & shortCourtName & " по делу № " & procedure.verdict_id
         End Function
 
         Public Sub OpenSampleFile()
