@@ -18,7 +18,7 @@ Namespace ManagerProcedureForms
           ' is on. Any other combination skips it.
           If Not (OBVEVO.Common.Settings.Instance.AShowInitialSaldo Or Not OBVEVO.Common.Settings.Instance.ShowWarningAboutInitialSaldo) Then
 
-            Using aDialog As New WarningConfirmationFinReportDialog(WarningKind.Saldo, onByConfig)
+            Using aDialog As New TransferWarningForm(WarningKind.Saldo, onByConfig)
 
               aDialog.ShowDialog(owner)
             End Using
@@ -29,7 +29,7 @@ Namespace ManagerProcedureForms
     Public Shared Sub ShowTransferSumsWarning(Optional ByVal owner As System.Windows.Forms.IWin32Window = Nothing)
 
       If Settings.Instance.ShowWarningAboutTransferSumsInManagerFinReport Then
-        Using aDialog As New WarningConfirmationFinReportDialog(WarningKind.Transfer, True)
+        Using aDialog As New TransferWarningForm(WarningKind.Transfer, True)
 
           aDialog.ShowDialog(owner)
         End Using
