@@ -151,7 +151,7 @@ Namespace ManagerProcedureForms
                 actionId = tRow.action_id
             End If
 
-            Dim frmCreateEditTplAction As New ActionTemplateEditForm(Guid.Empty, Me.AMAState.ProcedureID,
+            Dim frmCreateEditTplAction As New ActionTemplateForm2(Guid.Empty, Me.AMAState.ProcedureID,
                                                                      Guid.Empty, actionId,
                                                                      False)
             If frmCreateEditTplAction.ShowDialog(DirectCast(Me.AMAState, TemplateFormState).FormActionTemplate) = DialogResult.OK Then
