@@ -175,11 +175,11 @@ Namespace ManagerProcedureForms
                     ' DBNull payment date or payer become empty strings. The amount's
                     ' culture-specific comma is replaced by a dot, e.g. 1500,50 becomes "1500.50".
                     ' The result is a JSON string, or "" on cancel.
-                    Dim invoice As Object = New Global.DebtorWorkerImport.SelectedInvoiceRow(Of Boolean, Object, Object, String, Guid)(True,
-                        IIf(IsDBNull(row("payment_date")), String.Empty, DBCommon.StringDBValue(row, "payment_date", DBCommon.DBTypeEnum.DateTime)),
-                        IIf(IsDBNull(row("payer")), String.Empty, DBCommon.StringDBValue(row, "payer", DBCommon.DBTypeEnum.String)),
-                        row.amount.ToString().Replace(",", "."),
-                        row.transaction_id)
+                    Dim invoice As Object = New With {.status = True,
+                        .payment_date = IIf(IsDBNull(row("payment_date")), String.Empty, DBCommon.StringDBValue(row, "payment_date", DBCommon.DBTypeEnum.DateTime)),
+                        .payer = IIf(IsDBNull(row("payer")), String.Empty, DBCommon.StringDBValue(row, "payer", DBCommon.DBTypeEnum.String)),
+                        .amount = row.amount.ToString().Replace(",", "."),
+                        .transaction_id = row.transaction_id}
                     Return New System.Web.Script.Serialization.JavaScriptSerializer().Serialize(invoice)
                 End If
                 Return ""
