@@ -121,7 +121,7 @@ Public Class PersonFinancialAnalysisForm
 
         ' When the helper returns False, the region is replaced by the debtor address from the
         ' business layer. The same flag picks the actual (True) or permanent (False) address.
-        If Not RegionAddressHelper.ShowInfoAboutRegionNotInRegionList(region) Then
+        If Not RegionAddressHelper.RegionInListRegion(region) Then
             If Not dtrDeptor.use_fact_region_for_living_wage Then
                 region = BO.DeptorBO.GetDeptorAddress(dtrDeptor.deptor_id, Nothing, False)
             Else
