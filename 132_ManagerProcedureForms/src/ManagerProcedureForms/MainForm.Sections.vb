@@ -537,7 +537,7 @@ Partial Public Class MainController
         m_Inst = New AccountingOutcomeController(View)
         AMAState.AccountingSummarySectionKey = "AccountingOutcomeSection"
         AMAState.AccountingSummaryReportKey = "AccountingOutcomeSection"
-        AMAState.ContentView = New AccountingOutcomeGrid()
+        AMAState.ContentView = New AccountingOutcomeView()
         LoadContentView()
     End Sub
 

@@ -127,13 +127,13 @@ Public Class WindowManager
                 AccountingAllController2.CreateInstance(_currentFolder.View)
             Case "AccountingAllSection"
                 'Бух. отчетность
-                AccountingAllController.Initialize(_currentFolder.View)
+                AccountingAllController.CreateInstance(_currentFolder.View)
             Case "AccountingIncomeSection"
                 'Бух. отчетность
                 AccountingIncomeController.CreateInstance(_currentFolder.View)
             Case "AccountingOutcomeSection"
                 'Бух. отчетность
-                AccountingOutcomeController.Create(_currentFolder.View)
+                AccountingOutcomeController.CreateInstance(_currentFolder.View)
             Case "AssemblySection"
                 'Собрание кредиторов
                 AssemblyController.Create(_currentFolder.View)
