@@ -196,7 +196,7 @@ Namespace ManagerProcedureForms
             ' Assumes the _mail_no column exists; the other two columns are checked first.
             ContentViewGrid.Grid.Columns("_mail_no").CellViewer = New MailNumberRowPainter
             If ContentViewGrid.Grid.Columns("has_pinned_file") IsNot Nothing Then
-                ContentViewGrid.Grid.Columns("has_pinned_file").CellViewer = New PinnedFileCellViewer
+                ContentViewGrid.Grid.Columns("has_pinned_file").CellViewer = New AttachedFileCellViewer
             End If
             If ContentViewGrid.Grid.Columns("code_mark") IsNot Nothing Then
                 ContentViewGrid.Grid.Columns("code_mark").CellViewer = New MarkCellViewer
