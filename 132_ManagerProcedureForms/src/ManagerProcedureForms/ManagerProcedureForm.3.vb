@@ -199,7 +199,7 @@ Partial Public Class ManagerProcedureForm
 
 
         'Fill Event
-        _measureList.Init(MeasureBindingSource)
+        _measureList.Init(MeasureBindings)
 
         'Fill Subsidiairy tab
         Dim subsidiaryFileStore = New SubsidiaryBridge()

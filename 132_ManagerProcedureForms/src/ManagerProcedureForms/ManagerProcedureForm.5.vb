@@ -149,7 +149,7 @@ Partial Public Class ManagerProcedureForm
         DBCommon.SetDbValue(assport, "estimate_data", _additionalTab.EstimateInfo, DBCommon.DBTypeEnum.String)
 
 
-        DBCommon.SetDbValue(assport, "appeals", (New Web.Script.Serialization.JavaScriptSerializer).Serialize(_appealItems), DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(assport, "appeals", (New Web.Script.Serialization.JavaScriptSerializer).Serialize(_appeals), DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(assport, "measure", (New Web.Script.Serialization.JavaScriptSerializer).Serialize(ToDataMeasureInfos(_measureItems)), DBCommon.DBTypeEnum.String)
 
         DBCommon.SetDbValue(assport, "manager_email", _publishInfoTab2.ManagerEmail, DBCommon.DBTypeEnum.String)

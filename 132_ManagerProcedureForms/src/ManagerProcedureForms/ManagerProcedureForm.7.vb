@@ -546,13 +546,13 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
 #Region "Жалобы на действия АУ"
 
         Private Sub LoadAppeals(jsonString As String)
-            ' Null or empty input leaves _appealItems as it was.
+            ' Null or empty input leaves _appeals as it was.
             If jsonString Is Nothing Or String.IsNullOrEmpty(jsonString) Then
                 Return
             End If
 
             Try
-                _appealItems = New JavaScriptSerializer().Deserialize(Of List(Of AppealItem))(jsonString)
+                _appeals = New JavaScriptSerializer().Deserialize(Of List(Of AppealItem))(jsonString)
                 RefreshAppealsList()
             Catch ex As Exception
                 ' Parse errors come out as a BOException that keeps the cause.
@@ -566,7 +566,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
             ' Article and consideration date are shown only for non-physical procedures.
             Dim isInbAm As Boolean = Not DBCommon.ProcedureForPhysical(ProcedureId)
 
-            For Each appeal As AppealItem In _appealItems
+            For Each appeal As AppealItem In _appeals
                 Dim appealName As String = String.Empty
                 If Not String.IsNullOrEmpty(appeal.СведенияОЗаявителе) Then
                     appealName += appeal.СведенияОЗаявителе
@@ -629,7 +629,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
                 If _formMode <> 1 AndAlso
                     _formMode <> 3 Then
                     DBCommon.SetDbValue(_procedureDataSet.ManagerProcedure(0), "appeals",
-                                        New JavaScriptSerializer().Serialize(_appealItems),
+                                        New JavaScriptSerializer().Serialize(_appeals),
                                     DBCommon.DBTypeEnum.String)
                     BO.ManagerProcedureBO.Update(_procedureDataSet)
                 End If

@@ -43,7 +43,7 @@ Namespace ManagerProcedureForms
       ' -1 means that no appeal is selected. This check comes after the access check, so the
       ' warning can appear even with nothing selected.
       If assport = -1 Then Exit Sub
-      _appealItems.RemoveAt(assport)
+      _appeals.RemoveAt(assport)
       RefreshAppealsList()
     End Sub
 
@@ -68,14 +68,14 @@ Namespace ManagerProcedureForms
       If IsRecoveryMode OrElse IsSanationMode OrElse IsBankruptcyMode Then
         Dim defForm As New ArbitrationAppealForm(iReadonly, Nothing)
         If defForm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-          _appealItems.Add(defForm.Appeal)
+          _appeals.Add(defForm.Appeal)
           defForm.Close()
           RefreshAppealsList()
         End If
       Else
         Dim frm5 As New AppealEditForm(iReadonly, Nothing)
         If frm5.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-          _appealItems.Add(frm5.CurrentAppeal)
+          _appeals.Add(frm5.CurrentAppeal)
           frm5.Close()
           RefreshAppealsList()
         End If
@@ -98,16 +98,16 @@ Namespace ManagerProcedureForms
       End Try
 
       If IsRecoveryMode OrElse IsSanationMode OrElse IsBankruptcyMode Then
-        Dim defForm As New ArbitrationAppealForm(iReadonly, _appealItems(assport))
+        Dim defForm As New ArbitrationAppealForm(iReadonly, _appeals(assport))
         If defForm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-          _appealItems(assport) = defForm.Appeal
+          _appeals(assport) = defForm.Appeal
           defForm.Close()
           RefreshAppealsList()
         End If
       Else
-        Dim frm5 As New AppealEditForm(iReadonly, _appealItems(assport))
+        Dim frm5 As New AppealEditForm(iReadonly, _appeals(assport))
         If frm5.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-          _appealItems(assport) = frm5.CurrentAppeal
+          _appeals(assport) = frm5.CurrentAppeal
           frm5.Close()
           RefreshAppealsList()
         End If
@@ -139,7 +139,7 @@ Namespace ManagerProcedureForms
       If onByConfig.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
         ' A new measure is added to the binding source first. RefreshMeasureList then serializes
         ' it into the procedure row.
-        MeasureBindingSource.Add(onByConfig._measureInfo)
+        MeasureBindings.Add(onByConfig._measureInfo)
         RefreshMeasureList()
 
         onByConfig.Close()
@@ -192,7 +192,7 @@ Namespace ManagerProcedureForms
         Exit Sub
       End If
       If Alert.YesNo(Me, "Удалить меру?") Then
-        MeasureBindingSource.Remove(onByConfig)
+        MeasureBindings.Remove(onByConfig)
         Call RefreshMeasureList()
         Call UpdateFields()
       End If
@@ -202,9 +202,9 @@ Namespace ManagerProcedureForms
     Private Sub RefreshMeasureList()
       _measureItems.Clear()
 
-      For i As Integer = 0 To MeasureBindingSource.Count - 1
-        If Not DirectCast(MeasureBindingSource(i), MeasureInfo).ИзДелопроизводства Then
-          _measureItems.Add(DirectCast(MeasureBindingSource(i), MeasureInfo))
+      For i As Integer = 0 To MeasureBindings.Count - 1
+        If Not DirectCast(MeasureBindings(i), MeasureInfo).ИзДелопроизводства Then
+          _measureItems.Add(DirectCast(MeasureBindings(i), MeasureInfo))
         End If
       Next
 
@@ -265,9 +265,9 @@ Namespace ManagerProcedureForms
         Dim row = _procedureDataSet.ManagerProcedure(0)
         LoadFromString(row.measure)
         _measureItems.Clear()
-        For i As Integer = 0 To MeasureBindingSource.Count - 1
-          If Not DirectCast(MeasureBindingSource(i), MeasureInfo).ИзДелопроизводства Then
-            _measureItems.Add(DirectCast(MeasureBindingSource(i), MeasureInfo))
+        For i As Integer = 0 To MeasureBindings.Count - 1
+          If Not DirectCast(MeasureBindings(i), MeasureInfo).ИзДелопроизводства Then
+            _measureItems.Add(DirectCast(MeasureBindings(i), MeasureInfo))
           End If
         Next
 
@@ -277,7 +277,7 @@ Namespace ManagerProcedureForms
 
       ' The binding source is cleared before the queued adds run. Without this, items would appear
       ' twice.
-      MeasureBindingSource.Clear()
+      MeasureBindings.Clear()
       _measureItems = _measureItems.OrderBy(Function(obj) obj.ВидМеры).ThenBy(Function(obj) obj.ДатаПринятойМеры).ToList
 
       Dim iNumber As Integer = 1
@@ -286,15 +286,15 @@ Namespace ManagerProcedureForms
         iNumber += 1
       Next
 
-      _measureItems.ForEach(AddressOf QueueMeasureAdd)
+      _measureItems.ForEach(AddressOf ForwardAddMeasureItem)
 
       For Each m In _mailMeasures
         m.Номер = iNumber
         iNumber += 1
       Next
 
-      _mailMeasures.ForEach(AddressOf InsertMeasure)
-      _measureList.UpdateMeasureList(MeasureBindingSource)
+      _mailMeasures.ForEach(AddressOf ForwardAddMeasureEntry)
+      _measureList.UpdateMeasureList(MeasureBindings)
       _measureList.UpdateLayout()
     End Sub
 
@@ -312,15 +312,15 @@ Namespace ManagerProcedureForms
 
         ' The letter measures are rebuilt here, numbered after the saved count.
         LoadAllMeasures(_measureItems.Count)
-        MeasureBindingSource.Clear()
+        MeasureBindings.Clear()
         _measureItems = _measureItems.OrderBy(Function(obj) obj.ВидМеры).ThenBy(Function(obj) obj.ДатаПринятойМеры).ToList
 
         For i As Integer = 0 To _measureItems.Count - 1
           _measureItems(i).Номер = i + 1
         Next
 
-        _measureItems.ForEach(AddressOf QueueMeasureUpdate)
-        _mailMeasures.ForEach(AddressOf QueueMeasureRemove)
+        _measureItems.ForEach(AddressOf ForwardAddMeasureRecord)
+        _mailMeasures.ForEach(AddressOf ForwardAddMeasureRow)
       Catch ex As Exception
         Throw New BOException("Ошибка при получении мер по обеспечению сохранности", ex)
       End Try
