@@ -195,9 +195,9 @@ Partial Public Class ManagerProcedureForm
 #Region " Access Functions "
 
     Public Sub New(ByVal sonDoc As Guid, Optional ByVal tSpouseFolder As SettingFlagsState = Nothing)
-        ' Runs the parameterless constructor first, so the designer controls, the toolbar image
+        ' Runs the other half's constructor first (it runs the parameterless one and sets that half's ids), so the designer controls, the toolbar image
         ' list and the analytics call are all in place before the case is loaded.
-        Me.New()
+        Me.New(sonDoc, CType(Nothing, FormSettingFlagsState))
 
         ' The case must exist and return at least one row; an empty result throws on the index
         ' below before any field is set.

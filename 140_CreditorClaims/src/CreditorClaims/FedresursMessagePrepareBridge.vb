@@ -366,8 +366,8 @@ Namespace CreditorClaims
         Public Function OpenManagerProcedureProps(manProcId As Guid, cal_group_title As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProcedureProps
             Try
                 ' The flag tells the procedure form which screen opened it.
-                Dim fedresursMessagesOpenLoginSettings = New ManagerProcedureForm.FormSettingFlagsState()
-                fedresursMessagesOpenLoginSettings.AddSettingFlag(ManagerProcedureForm.ProcedureOpenFlags.OpenFromFormFedresursMessagePrepare)
+                Dim fedresursMessagesOpenLoginSettings = New ManagerProcedureForm.SettingFlagsState()
+                fedresursMessagesOpenLoginSettings.AddSettingFlag(ManagerProcedureForm.FormOpenFlags.OpenFromFormFedresursMessagePrepare)
 
                 Dim frmProcedure = New ManagerProcedureForm(manProcId, cal_group_title, fedresursMessagesOpenLoginSettings)
                 If (frmProcedure.ShowDialog() = Windows.Forms.DialogResult.OK) Then

@@ -42,7 +42,7 @@ Namespace ManagerProcedureForms
 #End Region
 
 
-        Public Sub New(manProcId As Guid, Optional state As FormSettingFlagsState = Nothing)
+        Private Sub New(manProcId As Guid, Optional state As FormSettingFlagsState = Nothing)
             Me.New()
             Dim procedureData As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(manProcId)
             _managerId = procedureData.ManagerProcedure(0).manager_id
@@ -66,7 +66,7 @@ Namespace ManagerProcedureForms
         End Sub
 
 
-        Public Sub New(manProcId As Guid, tabName As String, Optional state As FormSettingFlagsState = Nothing)
+        Private Sub New(manProcId As Guid, tabName As String, Optional state As FormSettingFlagsState = Nothing)
             Me.New(manProcId, state)
             ' When a tab name is given, every page is disabled and only the named one is
             ' re-enabled and selected. An unrecognised name leaves all pages disabled and the
