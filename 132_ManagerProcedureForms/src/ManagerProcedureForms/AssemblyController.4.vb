@@ -382,7 +382,7 @@ Namespace ManagerProcedureForms
                         ' opens the procedure properties on the tab that holds the Rosreestr
                         ' field.
                         If result = GARTARO.Data.CS.CustomMessageBox.CustomButtonResult.Button1 Then
-                            Using frm As New ManagerProcedureForm(Me.AMAState.ManProcId, "AdditionalTab", Nothing)
+                            Using frm As New ManagerProcedureForm(Me.AMAState.ManProcId, "AdditionalTab", CType(Nothing, ManagerProcedureForm.SettingFlagsState))
                                 frm.ShowDialog(Me.AMAState.MainForm)
                             End Using
                         End If

@@ -535,7 +535,7 @@ Public Class ManagerReportPreviewForm2
                                ' FormOperation doubles as the tab name handed to the procedure
                                ' dialog. The Select below uses it to decide which slice of data is
                                ' collected afterwards.
-                               Dim procedureForm As New ManagerProcedureForm(main_doc_id, args.FormOperation, Nothing)
+                               Dim procedureForm As New ManagerProcedureForm(main_doc_id, args.FormOperation, CType(Nothing, ManagerProcedureForm.SettingFlagsState))
                                If procedureForm.ShowDialog(Me) = DialogResult.OK Then
                                    baseManProc = ManagerProcedureBO.GetByManProcId(main_doc_id).ManagerProcedure(0)
                                    Select Case args.FormOperation

@@ -253,7 +253,7 @@ Partial Public Class AssemblyController
                 ' Button1 is the "fill in Rosreestr" button. It opens the procedure properties
                 ' directly on the additional tab.
                 If res = CustomMessageBox.CustomButtonResult.Button1 Then
-                    Using frm As New ManagerProcedureForm(AMAState.ManProcId, "AdditionalTab", Nothing)
+                    Using frm As New ManagerProcedureForm(AMAState.ManProcId, "AdditionalTab", CType(Nothing, ManagerProcedureForm.SettingFlagsState))
                         frm.ShowDialog(AMAState.MainForm)
                     End Using
                 End If
