@@ -180,9 +180,9 @@ Namespace ManagerProcedureForms
             Dim frm As New OBVEVO.WebForms.WebDocumentsBrowser("0000dddd-0000-dddd-0000-dddd0000dddd",
                                                                 Me.AMAState.ManProcId,
                                                                 assemblyCache.Json,
-                                                                AddressOf Forms.WebDocumentsBrowser.HtmlToWord,
-                                                                AddressOf Forms.WebDocumentsBrowser.PrintHtmlWordDocument,
-                                                                AddressOf Forms.WebDocumentsBrowser.OpenWordDocument
+                                                                AddressOf HtmlToWord,
+                                                                AddressOf PrintHtmlWordDocument,
+                                                                AddressOf OpenWordDocument
                                                                 )
             frm.ShowDialog(DirectCast(Me.View, Form))
         End Sub

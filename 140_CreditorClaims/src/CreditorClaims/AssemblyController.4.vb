@@ -577,9 +577,9 @@ Namespace ManagerProcedureForms
 
                 Using browser = New OBVEVO.WebForms.WebDocumentsBrowser(groupId,
                                                                          AMAState.ManProcId,
-                                                                         cache.Json, AddressOf View.HtmlToWord,
-                                                                         AddressOf View.PrintHtmlWordDocument,
-                                                                         AddressOf View.OpenWordDocument)
+                                                                         cache.Json, AddressOf HtmlToWord,
+                                                                         AddressOf PrintHtmlWordDocument,
+                                                                         AddressOf OpenWordDocument)
                     browser.ShowDialog(CType(View, Form))
                 End Using
             Catch ex As Exception
