@@ -595,7 +595,7 @@ Namespace BO
             ByRef list_params As ArrayList, _
             ByRef agendaParticipants As Dictionary(Of Guid, List(Of String)), _
             Optional ByVal isOnlyAgenda As Boolean = False, _
-            Optional ByVal participantList As List(Of OBVEVO.Model.Assembly.AssemblyParticipant) = Nothing)
+            Optional ByVal participantList As List(Of OBVEVO.Domain.CreditorMeetings.AssemblyParticipant) = Nothing)
 
             For Each ctr In contacts
                 Dim consultant_id As Guid = CType(ctr, Guid)
