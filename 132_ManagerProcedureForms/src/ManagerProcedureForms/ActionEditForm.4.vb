@@ -478,7 +478,7 @@ Namespace ManagerProcedureForms
                             End If
 
                             ' The registry table to link depends on the primary document's
-                            ' mail_type. Only a non-null value of 0 is treated as typeMailOut, and
+                            ' mail_type. Only a non-null value of 0 is treated as DocumentMail, and
                             ' a null mail_type leaves typeDocument at 0.
                             Dim typeDocument As Integer = 0
                             Dim primaryDocument = DocumentBO.GetById(assignor)
@@ -486,27 +486,27 @@ Namespace ManagerProcedureForms
                                 Dim primaryDocRow = primaryDocument.Document(0)
                                 If Not primaryDocRow.Ismail_typeNull Then
                                     typeDocument = CInt(primaryDocRow.mail_type)
-                                    If typeDocument = 0 Then typeDocument = DocumentDS.MailTypeVariants.typeMailOut
+                                    If typeDocument = 0 Then typeDocument = DBCommon.MailType.DocumentMail
                                 End If
                             End If
 
                             Select Case typeDocument
 
-                                Case DocumentDS.MailTypeVariants.typeMailOrder
+                                Case DBCommon.MailType.OrderMail
 
                                     Dim MailOrderDS = MailOrderBO.GetById(item.MailId)
                                     Dim MailOrder = MailOrderDS.MailOrder.FindBymail_id(item.MailId)
                                     DBCommon.SetDbValue(MailOrder, "original_document_id", Util.FormatGuid(doc.Value))
                                     MailOrderBO.Update(MailOrderDS)
 
-                                Case DocumentDS.MailTypeVariants.typeMailOut
+                                Case DBCommon.MailType.DocumentMail
 
                                     Dim MailOutDS = MailOutBO.GetById(item.MailId)
                                     Dim MailOut = MailOutDS.MailOut.FindBymail_id(item.MailId)
                                     DBCommon.SetDbValue(MailOut, "original_document_id", Util.FormatGuid(doc.Value))
                                     MailOutBO.Update(MailOutDS)
 
-                                Case DocumentDS.MailTypeVariants.typeMailOther
+                                Case DBCommon.MailType.CourtDelivery
 
                                     Dim MailOtherDS = MailOtherBO.GetById(item.MailId)
                                     Dim MailOther = MailOtherDS.MailOther.FindBymail_id(item.MailId)
