@@ -40,7 +40,7 @@ Partial Public Class DebtorForm
     ''' Field initializers run before the constructor body, so this bridge receives the form while
     ''' its designer controls are still Nothing.
     ''' </summary>
-    Private _paymentsController As ReceivingPaymentsBridge = New ReceivingPaymentsBridge(Me, New Action(AddressOf OnSaveRequested))
+    Private _paymentsController As ReceivingPaymentsBridge = New ReceivingPaymentsBridge(Me, New System.Action(AddressOf OnSaveRequested))
 #End Region
 
 #Region "Обработчики загрузки"

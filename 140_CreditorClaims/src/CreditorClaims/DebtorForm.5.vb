@@ -149,10 +149,11 @@ Partial Public Class DebtorForm
                     PassportDate = .Item(0).passport_date
                 End If
 
-                Dim PI As New OBVEVO.Domain.PassportDocument.PassportInfo() With {.Serial = DBCommon.StringDBValue(.Item(0), "passport_series", DBCommon.DBTypeEnum.String),
-                                      .Number = DBCommon.StringDBValue(.Item(0), "passport_number", DBCommon.DBTypeEnum.String),
-                                      .GivenCode = DBCommon.StringDBValue(.Item(0), "passport_code", DBCommon.DBTypeEnum.String),
-                                      .GivenBy = DBCommon.StringDBValue(.Item(0), "passport_given", DBCommon.DBTypeEnum.String),
+                Dim passportRow = .Item(0)
+                Dim PI As New OBVEVO.Domain.PassportDocument.PassportInfo() With {.Serial = DBCommon.StringDBValue(passportRow, "passport_series", DBCommon.DBTypeEnum.String),
+                                      .Number = DBCommon.StringDBValue(passportRow, "passport_number", DBCommon.DBTypeEnum.String),
+                                      .GivenCode = DBCommon.StringDBValue(passportRow, "passport_code", DBCommon.DBTypeEnum.String),
+                                      .GivenBy = DBCommon.StringDBValue(passportRow, "passport_given", DBCommon.DBTypeEnum.String),
                                       .GivenDate = PassportDate}
                 lnkPassport.Passport = PI
 
