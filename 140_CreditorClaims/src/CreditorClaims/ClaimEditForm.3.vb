@@ -262,7 +262,7 @@ Partial Public Class ClaimEditForm
         ' and then 200, the rests are 700 and 500.
         For Each ueinfo As CreditorRegistryDS.CreditorClaimHistoryRow In
                 GetCreditorRegDS.CreditorClaimHistory.
-                Where(Function(it) it.outcome_is_confirmed).
+                Where(Function(it) it._outcome_is_confirmed).
                 OrderBy(Function(it) it.date_paid)
 
             Dim ueinfoCurRowState As DataRowState = ueinfo.RowState
@@ -360,7 +360,7 @@ Partial Public Class ClaimEditForm
         ' carry the claim's transaction_id.
         Dim resultHistline As CreditorRegistryDS.CreditorClaimHistoryRow =
          Me.GetCreditorRegDS.CreditorClaimHistory.
-             Where(Function(it) it.outcome_is_confirmed).
+             Where(Function(it) it._outcome_is_confirmed).
              FirstOrDefault(Function(it) it.outcome_id = Me.GetClaimRow.transaction_id)
 
         Dim resultTransact As AccountDS.AccountTransactionRow =
