@@ -27,12 +27,12 @@ Partial Public Class DebtorForm
     ''' returns the edited dependent as JSON.
     ''' </summary>
     Public Function OpenDependentProps(Sum As String) As String Implements IExternalDebtor.OpenDependentProps
-        Dim dependentData As Dependent = Nothing
+        Dim dependentData As OBVEVO.Domain.DebtorFamily.Dependent.Dependent = Nothing
 
         'регразбор иждивенца из Json в Domian
         Try
             If (Not String.IsNullOrEmpty(Sum)) Then
-                dependentData = Json.JsonConvert.DeserializeObject(Of Dependent)(Sum)
+                dependentData = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.DebtorFamily.Dependent.Dependent)(Sum)
             End If
         Catch ex As Exception
             _log.Error("Произошла ошибка при десериализации данных иждивенца.", ex)
@@ -775,9 +775,9 @@ Partial Public Class DebtorForm
     ''' rather than Nothing.
     ''' </summary>
     Public Function OpenSpouseProps(own As String) As String Implements IExternalDebtor.OpenSpouseProps
-        Dim ds As Spouse = Nothing
+        Dim ds As OBVEVO.Domain.DebtorFamily.Spouse.Spouse = Nothing
         If Not String.IsNullOrEmpty(own) Then
-            ds = Json.JsonConvert.DeserializeObject(Of Spouse)(own)
+            ds = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.DebtorFamily.Spouse.Spouse)(own)
         End If
         Dim f As New GARTARO.Data.CS.Debtor.Forms.FormSpouseProps(ds, New Addresses.DataMartStatistic())
 
@@ -847,10 +847,10 @@ Partial Public Class DebtorForm
     ''' Empty input means a new heir; on cancel, the input JSON is returned unchanged.
     ''' </summary>
     Public Function OpenHeirProps(sJson As String) As String Implements IExternalDebtor.OpenHeirProps
-        Dim heir As DebtorHeir = Nothing
+        Dim heir As OBVEVO.Domain.DebtorFamily.Heirs.DebtorHeir = Nothing
 
         If Not String.IsNullOrEmpty(sJson) Then
-            heir = Json.JsonConvert.DeserializeObject(Of DebtorHeir)(sJson)
+            heir = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.DebtorFamily.Heirs.DebtorHeir)(sJson)
         End If
 
         Dim f As New GARTARO.Data.CS.Debtor.Forms.FormDebtorHeirProps(heir)
