@@ -713,7 +713,7 @@ Namespace ManagerProcedureForms
                                 End If
 
                             Case "OpenManagerProcedureProps"
-                                Dim mdb = New ManagerProcedureForm(_manProcId, bwArgs.FormOperation, Nothing)
+                                Dim mdb = New ManagerProcedureForm(_manProcId, bwArgs.FormOperation, CType(Nothing, ManagerProcedureForm.SettingFlagsState))
 
                                 If mdb.ShowDialog(Me) = DialogResult.OK Then
                                     managerProcedureData = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)

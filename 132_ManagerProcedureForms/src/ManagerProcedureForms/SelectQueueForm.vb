@@ -102,7 +102,7 @@ Public Class SelectQueueForm
         Me.Top = CInt((_controller.AMAState.MainForm.Bounds.Top + 164 - 24) * _scale + 24)
 
         If Me._closeClaimProps Then
-            Global.App.Analytics.CardIndex.A.Forms.FormCreditorClaimProps.Close()
+            My.Forms.CreditorClaimForm.Close()
         End If
         Me.Cursor = Cursors.Default
     End Sub

@@ -90,7 +90,7 @@ Namespace CreditorClaims
             ' When opened from the claim properties form, that form is closed so only one claim
             ' form is open.
             If _claimForm Then
-                App.Payments.MyAccessors.Forms.FormCreditorClaimProps.Close()
+                My.Forms.CreditorClaimForm.Close()
             End If
             Cursor = Cursors.Default
         End Sub

@@ -209,7 +209,7 @@ Partial Public Class UCProcedureSelector
                             End If
                         End If
                     Case "ShowProcedureProperty"
-                        Dim frmDeptor = New ManagerProcedureForm(selectedProcedure.ManagerProcedure(0).manproc_id, Nothing)
+                        Dim frmDeptor = New ManagerProcedureForm(selectedProcedure.ManagerProcedure(0).manproc_id, CType(Nothing, ManagerProcedureForm.SettingFlagsState))
                         frmDeptor.ShowDialog(AMABaseController.Instance.View)
                     Case "PrepareFedresursMessage"
                         Dim ctr As MainController = CType(AMABaseController.Instance, MainController)
