@@ -479,6 +479,14 @@ namespace GARTARO.WebView2Adapter
         }
 
         /// <summary>
+        /// Выполняет пользовательскую функцию JavaScript; аргументы передаются через WebView2Invoker.InvokeScriptClear.
+        /// </summary>
+        public async Task<string> InvokeScriptClear(string functionName, params object[] args)
+        {
+            return await WebView2Invoker.InvokeScriptClear(webViewBrowser, functionName, args);
+        }
+
+        /// <summary>
         /// Выполняется пользовательская функция JavaScript для корректной обработки события завершения COMmand объекта
         /// </summary>
         /// <param name="resultObj">Данные, отправленные в функцию в формате js-объекта.</param>
