@@ -67,7 +67,7 @@ Namespace ViewDocumentsDSTableAdapters
 
         Public Sub New()
             MyBase.New("ActionDocument", "SELECT AD.action_id, AD.document_id AS dd_document_id, D.name AS dd_document_name, D.custom AS dd_document_custom, D.name AS d_name," &
-                " A.name AS a_name, A.priority AS a_priority, A.deadline_desc AS a_deadline, S.planned_date AS a_deadline_date, S.done_action AS a_done, S.is_hided AS a_is_hided," &
+                " A.name AS a_name, A.priority AS a_priority, A.deadline_desc AS a_deadline, S.planned_date AS a_deadline_date, S.done_action AS a_done, A.custom AS a_custom, S.is_hided AS a_is_hided," &
                 " G.name AS g_groupname, P.shortname AS p_shortname, MP.manager_id, MP.procedure_id, MP.deptor_id" &
                 " FROM ManagerProcedure AS MP INNER JOIN ActionDocument AS AD ON AD.procedure_id = MP.procedure_id" &
                 " INNER JOIN Document AS D ON D.document_id = AD.document_id INNER JOIN ActionList AS A ON A.action_id = AD.action_id" &

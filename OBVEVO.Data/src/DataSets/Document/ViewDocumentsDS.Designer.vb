@@ -170,6 +170,7 @@ Partial Public Class ViewDocumentsDS
         Private columna_deadline_date As System.Data.DataColumn
         
         Private columna_done As System.Data.DataColumn
+        Private columna_custom As System.Data.DataColumn
         
         Private columna_is_hided As System.Data.DataColumn
         
@@ -247,6 +248,12 @@ Partial Public Class ViewDocumentsDS
         Public ReadOnly Property a_doneColumn() As System.Data.DataColumn
             Get
                 Return Me.columna_done
+            End Get
+        End Property
+        
+        Public ReadOnly Property a_customColumn() As System.Data.DataColumn
+            Get
+                Return Me.columna_custom
             End Get
         End Property
         
@@ -350,6 +357,7 @@ Partial Public Class ViewDocumentsDS
                     ByVal a_deadline As String,  _
                     ByVal a_deadline_date As Date,  _
                     ByVal a_done As Boolean,  _
+                    ByVal a_custom As Boolean,  _
                     ByVal a_is_hided As String,  _
                     ByVal a_name As String,  _
                     ByVal a_priority As String,  _
@@ -364,7 +372,7 @@ Partial Public Class ViewDocumentsDS
                     ByVal p_shortname As String,  _
                     ByVal procedure_id As System.Guid) As ViewDocumentsRow
             Dim rowViewDocumentsRow As ViewDocumentsRow = CType(Me.NewRow,ViewDocumentsRow)
-            rowViewDocumentsRow.ItemArray = New Object() {a_deadline, a_deadline_date, a_done, a_is_hided, a_name, a_priority, action_id, d_name, dd_document_custom, dd_document_id, dd_document_name, deptor_id, g_groupname, manager_id, p_shortname, procedure_id}
+            rowViewDocumentsRow.ItemArray = New Object() {a_deadline, a_deadline_date, a_done, a_custom, a_is_hided, a_name, a_priority, action_id, d_name, dd_document_custom, dd_document_id, dd_document_name, deptor_id, g_groupname, manager_id, p_shortname, procedure_id}
             Me.Rows.Add(rowViewDocumentsRow)
             Return rowViewDocumentsRow
         End Function
@@ -382,6 +390,7 @@ Partial Public Class ViewDocumentsDS
             Me.columna_deadline = Me.Columns("a_deadline")
             Me.columna_deadline_date = Me.Columns("a_deadline_date")
             Me.columna_done = Me.Columns("a_done")
+            Me.columna_custom = Me.Columns("a_custom")
             Me.columna_is_hided = Me.Columns("a_is_hided")
             Me.columna_name = Me.Columns("a_name")
             Me.columna_priority = Me.Columns("a_priority")
@@ -404,6 +413,8 @@ Partial Public Class ViewDocumentsDS
             Me.Columns.Add(Me.columna_deadline_date)
             Me.columna_done = New System.Data.DataColumn("a_done", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columna_done)
+            Me.columna_custom = New System.Data.DataColumn("a_custom", GetType(Boolean), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columna_custom)
             Me.columna_is_hided = New System.Data.DataColumn("a_is_hided", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columna_is_hided)
             Me.columna_name = New System.Data.DataColumn("a_name", GetType(String), Nothing, System.Data.MappingType.Element)
@@ -524,6 +535,19 @@ Partial Public Class ViewDocumentsDS
             End Get
             Set
                 Me(Me.tableViewDocuments.a_doneColumn) = value
+            End Set
+        End Property
+        
+        Public Property a_custom() As Boolean
+            Get
+                Try 
+                    Return CType(Me(Me.tableViewDocuments.a_customColumn),Boolean)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableViewDocuments.a_customColumn) = value
             End Set
         End Property
         
@@ -718,6 +742,14 @@ Partial Public Class ViewDocumentsDS
         
         Public Sub Seta_doneNull()
             Me(Me.tableViewDocuments.a_doneColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isa_customNull() As Boolean
+            Return Me.IsNull(Me.tableViewDocuments.a_customColumn)
+        End Function
+        
+        Public Sub Seta_customNull()
+            Me(Me.tableViewDocuments.a_customColumn) = System.Convert.DBNull
         End Sub
         
         Public Function Isa_is_hidedNull() As Boolean
