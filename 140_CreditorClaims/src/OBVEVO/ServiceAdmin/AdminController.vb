@@ -472,7 +472,7 @@ Namespace OBVEVO.ServiceAdmin
             Alert.Info(AdminState.AdminForm, sb.ToString())
         End Sub
 
-        Public Sub DialogChooseDBAfterActivation(ByVal eEfrsbSetting As WorkModeDialog)
+        Public Sub DialogChooseDBAfterActivation(ByVal eEfrsbSetting As Form)
             Dim dialog As New DbSettingsForm
             If dialog.ShowDialog(eEfrsbSetting) = DialogResult.OK Then
                 ' The chosen database is accepted only if the licensed manager exists on it. Only
