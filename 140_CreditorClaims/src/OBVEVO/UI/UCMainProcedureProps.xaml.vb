@@ -19,7 +19,7 @@ Partial Public Class UCMainProcedureProps
         If eManProcId <> Guid.Empty Then
             CType(UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart( _
                 Global.Interop.Datamart.DMStatisticSections.MainToolbarManagerProcedureProps, Nothing)
-            Dim eCustody As New ManagerProcedureForm(eManProcId)
+            Dim eCustody As New ManagerProcedureForm(eManProcId, Nothing)
             eCustody.ShowDialog(AMAState.MainForm)
             RefreshControls(eCustody)
 
