@@ -1107,7 +1107,7 @@ Namespace ManagerProcedureForms
         Private Function GetFileDirectoryNumberName(typedoc As String) As String
             Dim currentNumber As Integer = 1
             Dim numberstring As String = typedoc & "_" & currentNumber.ToString
-            Dim packetPath As String = Global.Approvals.MailPacketFolder.GetPacketFullPath(ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
+            Dim packetPath As String = Global.App.Interop.CorrespondenceFolders.GetMailTypeFolder(ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
 
             If Not Directory.Exists(packetPath) Then
                 Directory.CreateDirectory(packetPath)
@@ -1378,7 +1378,7 @@ Namespace ManagerProcedureForms
         Private Function GetMailDirectoryName(onlyFirstLevel As String) As String
             Dim managerProcedure = ManagerProcedureBO.GetByManProcId(_manProcId)
 
-            Dim defaultFolder As String = Global.Approvals.MailPacketFolder.GetPacketFullPath(managerProcedure.ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
+            Dim defaultFolder As String = Global.App.Interop.CorrespondenceFolders.GetMailTypeFolder(managerProcedure.ManagerProcedure(0).manproc_id, DBCommon.MailTypeEnum.MailOut)
 
             If Not Directory.Exists(defaultFolder) Then
                 Directory.CreateDirectory(defaultFolder)
