@@ -250,6 +250,27 @@ Partial Public Class LicenseManager3
         Alert.Warning(owner, text.ToString)
     End Sub
 
+    ''' <summary>
+    ''' The licence's count of simultaneously active users (active_manager_count) in force: in the
+    ''' Enterprise edition the computers working with this database at once may not outnumber it.
+    ''' Without a licence, or over the count, the limit warning is shown and the program stops.
+    ''' </summary>
+    Public Shared Sub CheckActiveManagerCount(ByVal activeManagerCount As Integer, ByVal managerName As String, ByVal owner As IWin32Window)
+        If LicenseManager2.CurrentLicense Is Nothing Then
+            Logger.ErrorFormat("Нет лицензии для входа арбитражного управляющего {0}", managerName)
+            ShowManagerLimitWarning("")
+            Environment.Exit(0)
+            Return
+        End If
+        If Not Common.g_IsEnterprise Then Return
+        Dim activeUsers As Integer = LegacyBO.GetActiveUserCount()
+        If activeManagerCount <= 0 OrElse activeUsers > activeManagerCount Then
+            Logger.ErrorFormat("По договору достигнуто максимальное количество одновременно работающих пользователей - работают: {0}, разрешено: {1}, АУ: {2}", activeUsers, activeManagerCount, managerName)
+            ShowManagerLimitWarning("")
+            Environment.Exit(0)
+        End If
+    End Sub
+
     Public Shared Function HasSubscriptionDate() As Boolean
         If LicenseManager2.IsLicensed AndAlso Not String.IsNullOrEmpty(LicenseManager2.CurrentLicense.subscription_date_end) Then
             Return True

@@ -283,7 +283,7 @@ Namespace ManagerProcedureForms
                 Sub()
                     Invoke(
                         Sub()
-                            Using supportForm As New InactiveSupportForm()
+                            Using supportForm As New SupportActivationForm()
                                 supportForm.ShowDialog(Me)
                             End Using
                         End Sub)

@@ -43,7 +43,7 @@ Namespace ManagerProcedureForms
                     Return True
 
                 Else
-                    Using fm As New InactiveSupportForm()
+                    Using fm As New SupportActivationForm()
                         fm.ShowDialog(_owner)
                         Return False
                     End Using

@@ -180,7 +180,7 @@ Public Class TaskFrontService
     Public Function ShowBlockingMessageIfNeeded() As Boolean
         Dim parentForm As Form = НайтиРодительскуюФорму()
         If Launcher.Host.IsSupportExpired OrElse Launcher.Host.IsTrial Then
-            Using supportForm As New InactiveSupportForm()
+            Using supportForm As New SupportActivationForm()
                 supportForm.ShowDialog(parentForm)
             End Using
             Return True

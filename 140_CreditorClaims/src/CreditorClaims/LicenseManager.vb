@@ -253,7 +253,7 @@ Partial Public Class LicenseManager
                 log.Debug("Запись информации о лицензии в файл временной лицензии успешно завершена.")
                 WorkspaceState.InitializeLicense()
 
-                AddManagersFrom_DordadorKeys(license.active_manager_count, Sum, Nothing)
+                LicenseManager3.CheckActiveManagerCount(license.active_manager_count, Sum, Nothing)
             End If
 
             If (ManagerExistsOnServer()) Then
@@ -331,7 +331,7 @@ Partial Public Class LicenseManager
                 .license_unpacked = localLicense.license_unpacked
             }
             Dim NumberManager As Integer = response.license_unpacked.active_manager_count
-            AddManagersFrom_DordadorKeys(NumberManager, Sum, Nothing)
+            LicenseManager3.CheckActiveManagerCount(NumberManager, Sum, Nothing)
 
             Return response
         End If

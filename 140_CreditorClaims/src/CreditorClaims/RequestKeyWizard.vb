@@ -103,7 +103,7 @@ Partial Public Class RequestKeyWizard
     End Sub
 
     Private Sub BuildCustomerPackage(ByVal lastName As String, ByVal middleName As String, ByVal firstName As String, ByVal managerNumber As String)
-        txtCustomerPackage.Text = LicenseKeys.BuildSignedRequest(LicenseManager2.AddManager(lastName, middleName, firstName, managerNumber, False))
+        txtCustomerPackage.Text = LicenseKeys.SerializeLicenseHolder(LicenseManager2.AddManager(lastName, middleName, firstName, managerNumber, False))
     End Sub
 
     Private Function ValidateNames() As Boolean

@@ -470,7 +470,7 @@ Public Class MainFormRefreshTask
     Private Sub Worker_DoWork(sender As Object, e As DoWorkEventArgs) Handles Worker.DoWork
         ' Called on the worker thread, unlike CheckQueriesTask, which calls it from
         ' ProgressChanged.
-        CType(AMABaseController.Instance, MainController).AMAState.MainForm.I()
+        CType(AMABaseController.Instance, MainController).AMAState.MainForm.RefreshToolbar()
     End Sub
 End Class
 
@@ -527,7 +527,7 @@ Public Class CheckQueriesTask
 
     Private Sub Worker_ProgressChanged() Handles Worker.ProgressChanged
         Dim procedureVM As WorkspaceState = CType(AMABaseController.Instance, MainController).AMAState
-        If procedureVM IsNot Nothing Then procedureVM.MainForm.I()
+        If procedureVM IsNot Nothing Then procedureVM.MainForm.RefreshToolbar()
     End Sub
 End Class
 
