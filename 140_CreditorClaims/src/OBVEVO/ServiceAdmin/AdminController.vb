@@ -566,7 +566,7 @@ Namespace OBVEVO.ServiceAdmin
         End Sub
 
         Public Sub RunWizardDB()
-            Dim eEfrsbSetting As New SetupWizardForm
+            Dim eEfrsbSetting As New DbSettingsForm
             eEfrsbSetting.ShowDialog(AdminState.AdminForm)
             ' Settings are reloaded even if the wizard was cancelled.
             Settings.Instance.RestoreMachineSettings()

@@ -13,6 +13,7 @@ using System.Threading;
 using Interop.Datamart;
 using GARTARO.Data.CS.Maintenance.Forms;
 using System.IO.Compression;
+using DbRepair;
 
 namespace GARTARO.Data.CS.Maintenance
 {
@@ -68,7 +69,7 @@ namespace GARTARO.Data.CS.Maintenance
             //Выводим появляющеефся форму ожидания начала оптимизации
             try
             {
-                waitForm = new MaintenanceForm("Оптимизация базы данных", showCancelMenu: true);
+                waitForm = new MaintenanceForm("Оптимизация базы данных", isCancellable: true);
                 waitForm.StartPosition = FormStartPosition.CenterScreen;
                 using (backgroundWorker)
                 {
@@ -79,13 +80,13 @@ namespace GARTARO.Data.CS.Maintenance
                         backgroundWorker.RunWorkerCompleted += InitializeOptimization;
 
                         waitForm.Show(settings.ParentForm);
-                        waitForm.ShowProgressMessage("Запуск оптимизации базы данных..");
+                        waitForm.WriteLogLine("Запуск оптимизации базы данных..");
 
                         EventHandler<CancelEventArgs> waitOpenConnectionFormClosing = (o, e) =>
                         {
                             backgroundWorker?.CancelAsync();
                             LogMessage("Оптимизация базы данных будет отменена...");
-                            waitForm.ShowProgressMessage(enableCancel: false);
+                            waitForm.SetCloseEnabled(false);
                             // The form stays open after the user asks to cancel. It closes only
                             // through waitForm.Close() once the worker has stopped, so the user
                             // cannot dismiss it mid-step. The cancel option is disabled so the
@@ -178,7 +179,7 @@ namespace GARTARO.Data.CS.Maintenance
                 #region Установка блокировки
 
                 // Определяем блокировку БД
-                maintenanceFileLockPath = Path.Combine(Settings.Instance.AConnectedFMRoot, "maintenance.lock");
+                maintenanceFileLockPath = Path.Combine(OBVEVO.Common.Settings.Instance.AConnectedFMRoot, "maintenance.lock");
                 LogMessage("  Создание файла блокировки maintenance.lock..");
 
                 // Пытаемся поставить блокировку
@@ -267,7 +268,7 @@ namespace GARTARO.Data.CS.Maintenance
                 {
                     try
                     {
-                        maintenanceBO.SetLastMaintenanceDate(DateTime.Now);
+                        maintenanceBO.SaveLastOptimizationDate(DateTime.Now);
                     }
                     catch (Exception ex)
                     {
@@ -466,7 +467,7 @@ namespace GARTARO.Data.CS.Maintenance
                     DebtorProcedureItem procedure = null;
                     try
                     {
-                        procedure = boMaintance.GetDebtorByGuid(procedureId);
+                        procedure = boMaintance.GetProcedureInfo(procedureId);
                         LogMessage(string.Format("    Архивирование процедуры \"{0}\"..", procedure));
                         boMaintance.CloseProcedure(procedureId);
                         LogMessage(string.Format("    ..Архивирование процедуры \"{0}\" успешно завершено.", procedure));
@@ -516,7 +517,7 @@ namespace GARTARO.Data.CS.Maintenance
                 #region Экспорт процедур
                 // One export statistic is sent per run, before the loop, however many procedures
                 // are selected.
-                SendStatistic(DMStatisticSections.ScrExport);
+                SendStatistic(DMStatisticSections.MaintenanceDeleteProcedures);
                 Action<string, int> progressCallback = 
                     (message, percent) => ShowProgressReceipt(message, percent);
 
@@ -535,7 +536,7 @@ namespace GARTARO.Data.CS.Maintenance
                     DateTime exportTime = DateTime.Now;
                     try
                     {
-                        procedure = boMaintance.GetDebtorByGuid(procedureId);
+                        procedure = boMaintance.GetProcedureInfo(procedureId);
 
                         LogMessage(string.Format("    Экспорт процедуры \"{0}\"..", procedure));
 
@@ -708,14 +709,14 @@ namespace GARTARO.Data.CS.Maintenance
         private string CreateMonthlyLogFolderPath(DateTime dateCreation)
         {
             return Path.Combine(
-                Settings.Instance.AConnectedFMRoot,
+                OBVEVO.Common.Settings.Instance.AConnectedFMRoot,
                 "Журнал оптимизации базы данных",
                 dateCreation.ToString("yyyy_MM"));
         }
 
         private void LogMessage(string message)
         {
-            waitForm.ShowProgressMessage(message);
+            waitForm.WriteLogLine(message);
 
             if (logWriter != null)
             {
@@ -767,9 +768,9 @@ namespace GARTARO.Data.CS.Maintenance
                 Alert.Info(initResult.ParentForm, "Оптимизация базы данных успешно завершена.");
 
                 // Ставим следующую дату оптимизации
-                Settings.Instance.NextMaintenanceRunDate = DateTime.Now.AddMonths(1);
+                OBVEVO.Common.Settings.Instance.NextMaintenanceRunDate = DateTime.Now.AddMonths(1);
                 //Снимаем игнорирование проверки оптимизации базы данных
-                Settings.Instance.IgnoreMaintenanceCheck = false;
+                OBVEVO.Common.Settings.Instance.IgnoreMaintenanceCheck = false;
             }
             else
             {
@@ -778,7 +779,7 @@ namespace GARTARO.Data.CS.Maintenance
                 sb.Append("Открыть файл журнала оптимизации базы данных?");
 
                 //Требуется для того, чтобы при программном открытии файла лога, оптимизация не запускалась заново
-                Settings.Instance.IgnoreMaintenanceCheck = true;
+                OBVEVO.Common.Settings.Instance.IgnoreMaintenanceCheck = true;
                 if (Alert.YesNoWarning(initResult.ParentForm, sb.ToString()))
                 {
                     // Explorer opens the journal folder with the log file selected, and then the
@@ -871,7 +872,7 @@ namespace GARTARO.Data.CS.Maintenance
 
                 case CompactProcessExitCodes.FailDbFileNotFound:
                     sb.AppendLine("Файл базы данных не найден по пути:");
-                    sb.AppendFormat("'{0}'.", Settings.Instance.AConnectedDBPath);
+                    sb.AppendFormat("'{0}'.", OBVEVO.Common.Settings.Instance.AConnectedDBPath);
                     break;
 
                 case CompactProcessExitCodes.FailDbFileIsUsing:
@@ -960,7 +961,7 @@ namespace GARTARO.Data.CS.Maintenance
             }
 
             string backupFilePath = CreateBackupFilePath();
-            string originalDbPath = Settings.Instance.AConnectedDBPath;
+            string originalDbPath = OBVEVO.Common.Settings.Instance.AConnectedDBPath;
 
             string procAssemblyLoc = AppDomain.CurrentDomain.BaseDirectory;
             log.DebugFormat("Maintenance process folder: {0}", procAssemblyLoc);
@@ -1185,7 +1186,7 @@ namespace GARTARO.Data.CS.Maintenance
         private string CreateBackupFilePath()
         {
             string backupFolderPath = Path.Combine(
-                Settings.Instance.AConnectedFMRoot,
+                OBVEVO.Common.Settings.Instance.AConnectedFMRoot,
                 "Резервные копии");
             // The backup name carries the time to the second, in yyyy-MM-dd_HH-mm-ss form. Two
             // runs in the same second would target the same file.
@@ -1219,57 +1220,57 @@ namespace GARTARO.Data.CS.Maintenance
             {
                 case CompactProcessExitCodes.Unknown:
                 {
-                    SendStatistic(DMStatisticSections.ScrOptimizationUnknowError);
+                    SendStatistic(DMStatisticSections.MaintenanceCompactResultUnknown);
                     break;
                 }
                 case CompactProcessExitCodes.OK:
                 {
-                    SendStatistic(DMStatisticSections.ScrOptimizationSuccess);
+                    SendStatistic(DMStatisticSections.MaintenanceCompactResultOK);
                     break;
                 }
                 case CompactProcessExitCodes.FailByUser:
                 {
-                    SendStatistic(DMStatisticSections.ScrOptimizationAbort);
+                    SendStatistic(DMStatisticSections.MaintenanceCompactResultFailByUser);
                     break;
                 }
                 case CompactProcessExitCodes.FailByCompactError:
                 {
-                    SendStatistic(DMStatisticSections.ScrOptimizationCompactError);
+                    SendStatistic(DMStatisticSections.MaintenanceCompactResultFailByCompactError);
                     break;
                 }
                 case CompactProcessExitCodes.FailByError:
                 {
-                    SendStatistic(DMStatisticSections.ScrOptimizationUnknownError);
+                    SendStatistic(DMStatisticSections.MaintenanceCompactResultFailByError);
                     break;
                 }
                 case CompactProcessExitCodes.ClosedByLock:
                 {
-                    SendStatistic(DMStatisticSections.ScrOptimizationSoftwareLock);
+                    SendStatistic(DMStatisticSections.MaintenanceCompactResultClosedByLock);
                     break;
                 }
                 case CompactProcessExitCodes.FailDbFileNotFound:
                 {
-                    SendStatistic(DMStatisticSections.ScrOptimizationFileNotFound);
+                    SendStatistic(DMStatisticSections.MaintenanceCompactResultFailDbFileNotFound);
                     break;
                 }
                 case CompactProcessExitCodes.FailDbFileIsUsing:
                 {
-                    SendStatistic(DMStatisticSections.ScrOptimizationFileIsUsing);
+                    SendStatistic(DMStatisticSections.MaintenanceCompactResultFailDbFileIsUsing);
                     break;
                 }
                 case CompactProcessExitCodes.FailNotEnoughDiskSpace:
                 {
-                    SendStatistic(DMStatisticSections.ScrOptimizationLackOfHdd);
+                    SendStatistic(DMStatisticSections.MaintenanceCompactResultFailNotEnoughDiskSpace);
                     break;
                 }
                 case CompactProcessExitCodes.FailSchemaNotEqualToEtalon:
                 {
-                     SendStatistic(DMStatisticSections.ScrBadSchemaVersion);
+                     SendStatistic(DMStatisticSections.MaintenanceCompactResultFailSchemaNotEqualToEtalon);
                     break;
                 }
                 case CompactProcessExitCodes.FailBackupCreation:
                 {
-                    SendStatistic(DMStatisticSections.ScrBadBackupPath);
+                    SendStatistic(DMStatisticSections.MaintenanceCompactResultFailBackupCreation);
                     break;
                 }
                 default: break;
