@@ -172,7 +172,7 @@ Namespace OBVEVO.Interop.Controllers
             ' The claim link needs both the estate items and the current claims. It is written
             ' only when both switches are on and the procedure allows it; otherwise no
             ' ItemClaimLink element appears at all, not even a marker.
-            If exportProcedureSetting.ExportMassa AndAlso exportProcedureSetting.ExportCurrentCreditorRegistry AndAlso OBVEVO.Data.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(procedureId, Nothing) Then
+            If exportProcedureSetting.ExportMassa AndAlso exportProcedureSetting.ExportCurrentCreditorRegistry AndAlso GARTARO.Data.CS.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(procedureId) Then
                 'связь объектов КМ и требований
                 If Not logAction Is Nothing Then
                     logAction.Invoke("Экспорт связи залогового имущества и текущего требования..", 0)

@@ -224,6 +224,24 @@ Partial Module DBCommon
         Dwelling = 108
         ProductionFacility = 109
         House = 110
+        ' r3a: the estate sections the procedure export (104 ExportProcedureController.ExportKM) writes apart
+        ' from the estate's items; no system row stands for them in the schema, and their ids (from the
+        ' value) collide with no EnumGuid.
+        [Property] = 111
+        RecordableProperty = 112
+        Deputy = 113
+        NotOnFinancialState = 114
+        ProvableInventory = 115
+        ImprovableRealty = 116
+        NotImprovableRealty = 117
+        BankLnvestAll = 118
+        BankLnvestFin = 119
+        Statute = 120
+        PrivatAirTransport = 121
+        Weapon = 122
+        OtherMovableAndImmovableProperty = 123
+        TheDebtor = 124
+        CreditRegistryOfRequestsCreditor = 125
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>
