@@ -554,9 +554,9 @@ Public Class DatabaseUpdateWorker
 
 
                 'Обновление 32900 items
-                ItemList.ItemList32901To3300.UpdateItemListTo3300(release.DBVersion.Version, connection, transaction)
+                OBVEVO.DBUpdate.ItemList.ItemList32901To3300.UpdateItemListTo3300(release.DBVersion.Version, connection, transaction)
                 DBSchemaUpdate.DropIndexAndTableTo3300.UpdateDropIndexAndTableTo3300(release.DBVersion.Version, connection, transaction)
-                ItemList.PersonalPropertyUpdateReason33001To4100.UpdateItemListPersonalItemTo4100(release.DBVersion.Version, connection, transaction)
+                OBVEVO.DBUpdate.ItemList.PersonalPropertyUpdateReason33001To4100.UpdateItemListPersonalItemTo4100(release.DBVersion.Version, connection, transaction)
                 'Обновление dependentsJson в debtorJson
                 DebtorUpdate.DebtorDependentsJsonTo4200.UpdateDetorDependentsTo4200(release.DBVersion.Version, connection, transaction)
                 ManagerProcedureUpdate.ManagerProcedureTo43000.UpdateManagerProcedureTo43000(release.DBVersion.Version, connection, transaction)
