@@ -1893,7 +1893,7 @@ Partial Public Class MailOutPropsForm
     End Sub
 
     Private Function GetFileStorageCategory(Optional ByVal create As Boolean = False) As String
-        Return Approvals.FileStorageManager.GetFileStorageCategory(mg_ManProcId, mg_MailID, DBCommon.MailTypeEnum.MailOut, create)
+        Return Global.App.Interop.CorrespondenceFolders.GetOrCreateCaseFolder(mg_ManProcId, mg_MailID, DBCommon.MailTypeEnum.MailOut, create)
     End Function
 
     ''' <summary>

@@ -77,10 +77,10 @@ namespace GARTARO.Data.CS.RPSS
 
         private static LetterContact MapLetterContact(MailOutInfo eColumn)
         {
-            // Only a request of type ФЛ_ЗАЯВЛЕНИЕ makes the recipient a person with split name
+            // Only a request of type Debtor (a natural-person debtor) makes the recipient a person with split name
             // parts; any other type is sent as an organisation with FullName set and the name
             // parts left empty.
-            bool isDebtor = eColumn.RequestType == RequestTypeEnum.ФЛ_ЗАЯВЛЕНИЕ;
+            bool isDebtor = eColumn.RequestType == RequestTypeEnum.Debtor;
 
             return new LetterContact
             {

@@ -43,7 +43,7 @@ namespace GARTARO.Data.CS.RPSS
             if (sendLetterResponse.IsOK)
             {
                 mailOut.RpssId = sendLetterResponse.LetterId.ToString();
-                mailOut.RpssStatus = RpssMailStatus.AvailableForSign;
+                mailOut.RpssStatus = RpssMailStatus.WaitSendingApi;
                 // The local time of the successful send, recorded as the postal-service creation
                 // date.
                 mailOut.RpssCreateDate = DateTime.Now;
