@@ -174,14 +174,14 @@ Namespace ManagerProcedureForms
 
     Private Sub UpdateMailNumberProp(Optional document As DocumentDS.DocumentRow = Nothing)
       ' Acts only when registration is requested and the grid has no matching row. The underscore
-      ' placeholder means no real number, so the mailing_index parameter keeps its old value.
+      ' placeholder means no real number, so the outgoing-number parameter keeps its old value.
       If cbMailOut.Checked AndAlso Not HasMatchingGridRow() Then
         Dim mailOutItem = BuildMailOutRecord()
         If mailOutItem IsNot Nothing AndAlso Not String.IsNullOrEmpty(mailOutItem.MailNumber) Then
           If mailOutItem.MailNumber <> "________________" Then
             If mailOutItem.MailId <> Guid.Empty Then
               Dim param = _generator.Params.Rows.Cast(Of InternalDS.PropsRow)().FirstOrDefault(Function(w)
-                                                                                                 Return w.dataname = ConstFields.mailing_index
+                                                                                                 Return w.dataname = Templates.EmbeddedFields.ОАУ_НомерИсходящего
                                                                                                End Function)
               If param IsNot Nothing Then
                 param.value = mailOutItem.MailNumber
