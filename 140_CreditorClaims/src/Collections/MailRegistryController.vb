@@ -197,13 +197,13 @@ Public Class MailRegistryController
             russianPostMailInfo.EnvelopeType = envelopeType
             Select Case registryRow.type_payment
                 Case "franking"
-                    russianPostMailInfo.PaymentMethod = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostPaymentMethods.Stamp
+                    russianPostMailInfo.PaymentMethod = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostPaymentMethods.Franking
                 Case "stamp"
-                    russianPostMailInfo.PaymentMethod = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostPaymentMethods.Present
+                    russianPostMailInfo.PaymentMethod = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostPaymentMethods.Stamp
                 Case "online_payment_mark"
-                    russianPostMailInfo.PaymentMethod = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostPaymentMethods.Online
+                    russianPostMailInfo.PaymentMethod = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostPaymentMethods.OnlinePaymentMark
                 Case "cashless"
-                    russianPostMailInfo.PaymentMethod = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostPaymentMethods.OnlineCard
+                    russianPostMailInfo.PaymentMethod = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostPaymentMethods.Cashless
             End Select
             Select Case registryRow.mail_type
                 Case 1
@@ -224,11 +224,11 @@ Public Class MailRegistryController
 
             Select Case registryRow.type_notification
                 Case "without_notice"
-                    russianPostMailInfo.NotificationType = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostNotificationTypes.WithoutNotification
+                    russianPostMailInfo.NotificationType = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostNotificationTypes.WithoutNotice
                 Case "simple_notice"
-                    russianPostMailInfo.NotificationType = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostNotificationTypes.SimpleNotification
+                    russianPostMailInfo.NotificationType = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostNotificationTypes.SimpleNotice
                 Case "order_notice"
-                    russianPostMailInfo.NotificationType = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostNotificationTypes.OrderNotification
+                    russianPostMailInfo.NotificationType = GARTARO.Data.CS.Documents.RussianPostExcel.RussianPostNotificationTypes.OrderedNotice
             End Select
             russianPostMailInfo.IsNoReturn = registryRow.no_return = 1
             russianPostMailInfoList.Add(russianPostMailInfo)

@@ -293,7 +293,7 @@ Namespace CreditorClaims
 				result = selectDocumentDialog.FileName
 			End If
 
-			Dim resultJson = serializer.Serialize(New App.Hashing.PathHolder(Of String)(result))
+			Dim resultJson = serializer.Serialize(New App.Interop.ResultHolder(Of String)(result))
 
 			Return resultJson
 		End Function

@@ -1676,11 +1676,8 @@ Public Class MailOutForm
         If CInt(comboTypeRequest.SelectedValue) = 3 Then
             Try
                 If evrono.[Module].FileCheck(item.FullFilePath) Then
-                    Using importForm As Form = evrono.binded.ImportPackage(item.FullFilePath, False, DB.g_Connection.ConnectionString, Me, _manprocId)
-                        importForm.Owner = Me
-                        importForm.StartPosition = FormStartPosition.CenterScreen
-                        importForm.ShowDialog()
-                    End Using
+                    ' The module shows its import form itself, owned by this form, modally and centred on the screen.
+                    evrono.binded.[Module].ImportPackage(item.FullFilePath, False, DB.g_Connection.ConnectionString, Me, _manprocId)
                 End If
             Catch ex As Exception
                 Log.[Error]("Ошибка формы модуля evrono: {0}", ex)

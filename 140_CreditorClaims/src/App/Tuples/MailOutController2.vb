@@ -1019,10 +1019,8 @@ Public Class MailOutController2
         Dim alarmPack = CorrespondenceFolders.GetMailTypeFolder(AMAState.ManProcId, DBCommon.MailTypeEnum.MailOut)
 
         Try
-            Using packageForm = binded.[Module].ExportPackage(alarmPack, False, DB.g_Connection.ConnectionString, Nothing, AMAState.ManProcId)
-                packageForm.StartPosition = FormStartPosition.CenterScreen
-                packageForm.ShowDialog()
-            End Using
+            ' The module shows its export form itself, modally and centred on the screen.
+            valvinia.[mod].evrono.binded.[Module].ExportPackage(alarmPack, False, DB.g_Connection.ConnectionString, Nothing, AMAState.ManProcId)
         Catch ex As Exception
             ' Errors from the package form are logged, not shown, and the grid is still refreshed
             ' afterwards.

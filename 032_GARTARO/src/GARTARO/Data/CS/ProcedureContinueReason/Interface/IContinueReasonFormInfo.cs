@@ -1,4 +1,3 @@
-using System;
 using System.Windows.Forms;
 
 namespace GARTARO.Data.CS.ProcedureContinueReason.Interface
@@ -10,7 +9,8 @@ namespace GARTARO.Data.CS.ProcedureContinueReason.Interface
     {
         DialogResult DialogResult { get; set; }
 
-        Enum ContinueReason { get; }
+        /// <summary>The chosen reason flags (a boxed ContinueReasonKP or ContinueReasonRI).</summary>
+        object ContinueReason { get; }
 
         string CustomText { get; }
 

@@ -1,4 +1,5 @@
 using System;
+using GARTARO.Data.CS.ProcedureContinueReason.Interface;
 
 namespace GARTARO.Data.CS.ProcedureContinueReason.Internal
 {
@@ -14,5 +15,7 @@ namespace GARTARO.Data.CS.ProcedureContinueReason.Internal
         public abstract string CustomText { get; }
 
         protected abstract void ContinueReasonChanged(object sender, EventArgs e);
+
+        object IContinueReasonFormInfo.ContinueReason => _reasons;
     }
 }
