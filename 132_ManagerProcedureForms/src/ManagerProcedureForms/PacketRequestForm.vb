@@ -1488,6 +1488,14 @@ Partial Public Class PacketRequestForm
         Return ManagerBO.GetManagerInfo(_managerId)
     End Function
 
+    ''' <summary>
+    ''' The requests ticked on the page when the form was opened without a list of its own: none,
+    ''' so the user picks them there.
+    ''' </summary>
+    Private Function GetDefaultRequestList() As DBCommon.RequestTypeEnum()
+        Return New DBCommon.RequestTypeEnum() {}
+    End Function
+
     Private Function GetProcedureInfo() As Object
         Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(_requestLink)
     End Function

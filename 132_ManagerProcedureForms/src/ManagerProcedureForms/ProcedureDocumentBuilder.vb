@@ -167,7 +167,7 @@ Public Class ProcedureDocumentBuilder
             ' Open-ended control is printed as a blank date to fill in by hand.
             content.AppendLine("<finish_control_date>__.__.____ г.</finish_control_date>") 'Дата окончания контроля
         End If
-        Dim instanceCP As New ControlPersonBO(DB.g_Connection, manProcId)
+        Dim instanceCP As New GARTARO.Subsidiary.Data.BO.ControlPersonBO(DB.g_Connection, manProcId)
         Dim arrControlPersons As List(Of ControlPersonChangeLogInfo) = instanceCP.GetControlPersonControlsInfo(controlprs.ControlChangeLog)
         content.AppendLine(_listControlPersonsXml(arrControlPersons))
 

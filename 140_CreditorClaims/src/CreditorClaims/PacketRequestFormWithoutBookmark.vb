@@ -1532,6 +1532,14 @@ Partial Public Class PacketRequestForm
         Return OBVEVO.Data.BO.ManagerBO.GetManagerInfo(_manager_id)
     End Function
 
+    ''' <summary>
+    ''' The requests ticked on the page when the form was opened without a list of its own: none,
+    ''' so the user picks them there.
+    ''' </summary>
+    Private Function GetRequestsToSelect() As DBCommon.RequestTypeEnum()
+        Return New DBCommon.RequestTypeEnum() {}
+    End Function
+
     Private Function GetProcedureInfo() As Object
         Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(_man_proc_id)
     End Function
