@@ -1345,7 +1345,7 @@ Partial Public Class PacketRequestForm
         Dim result As String
         If String.IsNullOrEmpty(message) Then
             ' On success the page gets the refreshed debtor info, not only a flag.
-            result = JsonConvert.SerializeObject(New Accounts.DebtorResult(Of Boolean, DebtorData.DebtorFullInfo)(True, GetDebtorFullInfo()))
+            result = JsonConvert.SerializeObject(New With {.result = True, .debtorInfo = GetDebtorFullInfo()})
         Else
             result = JsonConvert.SerializeObject(New App.Messaging.ResultOrError(Of Boolean, String)(False, message))
         End If

@@ -52,7 +52,7 @@ Namespace CreditorClaims
 				_manProcId = New Guid(manProcId)
 				_manProcRow = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
 			End If
-			Dim manProcInfo = New App.Messaging.ProcedureKey(Of Guid, String, String)(_manProcId, _manProcRow.verdict_def_id, OBVEVO.Data.BO.ContactBO.GetById(_manProcRow.contact_id, Nothing).Contact(0).ContactFullName)
+			Dim manProcInfo = New With {.manProcId = _manProcId, .verdictDefId = _manProcRow.verdict_def_id, .contactName = OBVEVO.Data.BO.ContactBO.GetById(_manProcRow.contact_id, Nothing).Contact(0).ContactFullName}
 
 			Dim listAsJson$
 
@@ -117,9 +117,9 @@ Namespace CreditorClaims
 			End Try
 
 			If String.IsNullOrEmpty(error_msg) Then
-				json = serializer.Serialize(New App.ContractValidation.FileResult(Of Guid, Boolean, String)(courtDoc.ID, True, courtDoc.FilePath))
+				json = serializer.Serialize(New With {.id = courtDoc.ID, .result = True, .filePath = courtDoc.FilePath})
 			Else
-				json = serializer.Serialize(New Accounting.ResultError(Of Boolean, String, String)(False, error_msg, courtDoc.FilePath))
+				json = serializer.Serialize(New With {.result = False, .[error] = error_msg, .filePath = courtDoc.FilePath})
 			End If
 			Return json
 		End Function
@@ -154,7 +154,7 @@ Namespace CreditorClaims
 				error_msg = ex.Message
 			End Try
 			If String.IsNullOrEmpty(error_msg) Then
-				json = serializer.Serialize(New Accounts.IdResult(Of Guid, Boolean)(courtDoc.ID, True))
+				json = serializer.Serialize(New With {.id = courtDoc.ID, .result = True})
 			Else
 				json = serializer.Serialize(New App.Messaging.ResultOrError(Of Boolean, String)(False, error_msg))
 			End If
@@ -174,7 +174,7 @@ Namespace CreditorClaims
 				error_msg = ex.Message
 			End Try
 			If String.IsNullOrEmpty(error_msg) Then
-				json = serializer.Serialize(New Accounts.IdResult(Of [Object], Boolean)(courtDoc("id"), True))
+				json = serializer.Serialize(New With {.id = courtDoc("id"), .result = True})
 			Else
 				json = serializer.Serialize(New App.Messaging.ResultOrError(Of Boolean, String)(False, error_msg))
 			End If
@@ -267,7 +267,7 @@ Namespace CreditorClaims
 				End If
 
 				If Not String.IsNullOrEmpty(html) Then
-					json = serializer.Serialize(New App.Interop.FileSet(Of Boolean, String, String, String, Integer)(True, courtDoc.FilePath, html, courtDoc.Name, courtDoc.Type))
+					json = serializer.Serialize(New With {.result = True, .filePath = courtDoc.FilePath, .html = html, .name = courtDoc.Name, .type = courtDoc.Type})
 				Else
 					json = serializer.Serialize(New App.Messaging.ResultOrError(Of Boolean, String)(False, String.Format("Файл '{0}' не найден.", absoluteCourtDocPath)))
 				End If
@@ -379,7 +379,7 @@ Namespace CreditorClaims
 			Public _verdictDefId$
 			Public _closed As Boolean
 			Public Function ToResult() As [Object]
-				Return New App.ContractValidation.ProcedureRecord(Of String, String, String, String, Boolean)(_manprocId, _debtorName, _procedureName, _verdictDefId, _closed)
+				Return New With {.manprocId = _manprocId, .debtorName = _debtorName, .procedureName = _procedureName, .verdictDefId = _verdictDefId, .closed = _closed}
 			End Function
 			Public Sub New(ByVal row As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow)
 				_manprocId = row.manproc_id.ToString()

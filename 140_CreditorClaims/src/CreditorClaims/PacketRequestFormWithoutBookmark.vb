@@ -1363,7 +1363,7 @@ Partial Public Class PacketRequestForm
 
         If String.IsNullOrEmpty(errorMessage) Then
             ' On success the page receives debtor info read again after the update.
-            Return Newtonsoft.Json.JsonConvert.SerializeObject(New Accounts.DebtorResult(Of Boolean, DebtorFullInfo)(True, GetDebtorInfo()))
+            Return Newtonsoft.Json.JsonConvert.SerializeObject(New With {.result = True, .debtorInfo = GetDebtorInfo()})
         Else
             Return Newtonsoft.Json.JsonConvert.SerializeObject(New App.Messaging.ResultOrError(Of Boolean, String)(False, errorMessage))
         End If
