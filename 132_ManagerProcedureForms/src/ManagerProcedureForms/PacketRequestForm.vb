@@ -1345,7 +1345,7 @@ Partial Public Class PacketRequestForm
         Dim result As String
         If String.IsNullOrEmpty(message) Then
             ' On success the page gets the refreshed debtor info, not only a flag.
-            result = JsonConvert.SerializeObject(New ResultPair(Of Boolean, DebtorData.DebtorFullInfo)(True, GetDebtorFullInfo()))
+            result = JsonConvert.SerializeObject(New With {.result = True, .debtorInfo = GetDebtorFullInfo()})
         Else
             result = JsonConvert.SerializeObject(New App.Messaging.ResultOrError(Of Boolean, String)(False, message))
         End If
@@ -1486,6 +1486,14 @@ Partial Public Class PacketRequestForm
 
     Private Function GetManagerFullInfo() As ManagerFullInfo
         Return ManagerBO.GetManagerInfo(_managerId)
+    End Function
+
+    ''' <summary>
+    ''' The requests ticked on the page when the form was opened without a list of its own: none,
+    ''' so the user picks them there.
+    ''' </summary>
+    Private Function GetDefaultRequestList() As DBCommon.RequestTypeEnum()
+        Return New DBCommon.RequestTypeEnum() {}
     End Function
 
     Private Function GetProcedureInfo() As Object

@@ -1363,7 +1363,7 @@ Partial Public Class PacketRequestForm
 
         If String.IsNullOrEmpty(errorMessage) Then
             ' On success the page receives debtor info read again after the update.
-            Return Newtonsoft.Json.JsonConvert.SerializeObject(New Accounts.DebtorResult(Of Boolean, DebtorFullInfo)(True, GetDebtorInfo()))
+            Return Newtonsoft.Json.JsonConvert.SerializeObject(New With {.result = True, .debtorInfo = GetDebtorInfo()})
         Else
             Return Newtonsoft.Json.JsonConvert.SerializeObject(New App.Messaging.ResultOrError(Of Boolean, String)(False, errorMessage))
         End If
@@ -1530,6 +1530,14 @@ Partial Public Class PacketRequestForm
 
     Private Function GetManagerInfo() As ManagerFullInfo
         Return OBVEVO.Data.BO.ManagerBO.GetManagerInfo(_manager_id)
+    End Function
+
+    ''' <summary>
+    ''' The requests ticked on the page when the form was opened without a list of its own: none,
+    ''' so the user picks them there.
+    ''' </summary>
+    Private Function GetRequestsToSelect() As DBCommon.RequestTypeEnum()
+        Return New DBCommon.RequestTypeEnum() {}
     End Function
 
     Private Function GetProcedureInfo() As Object
