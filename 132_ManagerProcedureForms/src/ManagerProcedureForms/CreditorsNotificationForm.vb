@@ -410,7 +410,7 @@ Partial Public Class CreditorsNotificationForm
                     Else
                         ' The final .doc goes into a subfolder named _docName under the procedure
                         ' output folder.
-                        Dim outputFolder = Global.Approvals.OutputFolderHelper.GetOutputFolderPath(ManProcRowCache.manproc_id, DBCommon.MailTypeEnum.MailOut)
+                        Dim outputFolder = App.Interop.CorrespondenceFolders.GetMailTypeFolder(ManProcRowCache.manproc_id, DBCommon.MailTypeEnum.MailOut)
                         Dim subFolder = Path.Combine(outputFolder, _docName)
                         Directory.CreateDirectory(subFolder)
 
@@ -1247,7 +1247,7 @@ Partial Public Class CreditorsNotificationForm
         ' Without ProPlus every operation is allowed.
         If Not OBVEVO.Common.Common.g_IsProPlus Then Return True
         Return PermissionChecker.IsOperationAvailable(
-            PermissionFunctionEnum.EditManagerProcedureCreditorExclusionFromRegister,
+            WorkspaceState.CurrentUser,
             CurrentAmaState.ProjectGroup,
             operation)
     End Function

@@ -113,7 +113,7 @@ Public Class ManagerSearchForm2
 		Me.DialogResult = DialogResult.Cancel
 		LicenseManager2.IsUpdateRequired = True
 
-		Dim activation As New ActivationDialog()
+		Dim activation As New RequestKeyWizard()
 		activation.ShowDialog()
 
 	End Sub

@@ -334,9 +334,9 @@ Public Class RussianPostHelper
    ''' </summary>
    ''' <returns></returns>
    Public Shared Function IsServiceAllowed() As Boolean
-      ' A corrected registry that has debtors blocks the service, whatever the registration status
-      ' is.
-      If ProcessStage.ReestrCorrected AndAlso Not ProcessStage.selected_registry Is Nothing AndAlso ProcessStage.selected_registry.debtors_count > 0 Then
+      ' A license with a positive debtors_count blocks the service, whatever the registration
+      ' status is.
+      If LicenseManager2.IsLicensed AndAlso Not LicenseManager2.CurrentLicense Is Nothing AndAlso LicenseManager2.CurrentLicense.debtors_count > 0 Then
          Return False
       Else
          ' Also requires supported registration and not the lite edition.

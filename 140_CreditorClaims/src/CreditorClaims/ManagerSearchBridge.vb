@@ -229,7 +229,7 @@ Public Class ManagerSearchBridge
                 _form.DialogResult = DialogResult.None
                 Return
             End If
-            Dim eEfrsbSetting1 As New managers(_searchModel.efrsb_numb.Trim(), _searchModel.fio.Trim(), New List(Of procedure), source_manager.GALRIRIX_MAIN)
+            Dim eEfrsbSetting1 As New managers(_searchModel.efrsb_numb.Trim(), _searchModel.fio.Trim(), New List(Of procedure), source_manager.ama_pro_licenses)
             Dim eEfrsbSetting2 = LicenseManager.GetLicense(eEfrsbSetting1, _searchModel.email, _searchModel.phone, "FormManagerSearch")
             If eEfrsbSetting2 IsNot Nothing And eEfrsbSetting2.license_unpacked IsNot Nothing Then
                 ' CurrentLicense must be assigned before the record and auto-login steps below,
@@ -855,7 +855,7 @@ Public Class ManagerSearchBridge
         Dim license = aj1.EndInvoke(ab1)
 
         ' Built before the Try, from the page's fio and register number.
-        Dim kuk As New managers(ayk.efrsb_numb.Trim(), ayk.fio.Trim(), New List(Of procedure), source_manager.GALRIRIX_MAIN)
+        Dim kuk As New managers(ayk.efrsb_numb.Trim(), ayk.fio.Trim(), New List(Of procedure), source_manager.ama_pro_licenses)
 
         Try
             If license IsNot Nothing And license.license_unpacked IsNot Nothing Then
