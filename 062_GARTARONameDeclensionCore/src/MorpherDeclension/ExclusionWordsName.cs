@@ -7,7 +7,7 @@ namespace GARTARO.NameDeclension.Core.MorpherDeclension
     /// <summary>
     /// Склонение ФИО, записанного одной строкой
     /// </summary>
-    public static class ExclusionWordsName
+    public static partial class ExclusionWordsName
     {
         /// <summary>
         /// ФИО в нужном падеже; пустая строка возвращается как есть.

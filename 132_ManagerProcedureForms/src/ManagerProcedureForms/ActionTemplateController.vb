@@ -128,7 +128,7 @@ Namespace ManagerProcedureForms
 
         Public Overrides ReadOnly Property PrintActions As OBVEVO.UIBase.Action()
             Get
-                Return New OBVEVO.UIBase.Action() {GridViewBase.PrintActionGroup.PrintAction, GridViewBase.PrintActionGroup.PrintPreviewAction}
+                Return New OBVEVO.UIBase.Action() {GridViewBase.ActionDefinitions.GridReportAction, GridViewBase.ActionDefinitions.GridReportWordAction}
             End Get
         End Property
 

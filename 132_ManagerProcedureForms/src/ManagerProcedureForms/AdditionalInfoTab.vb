@@ -173,9 +173,9 @@ Public Class AdditionalInfoTab
     Public Function OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor() As String Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor
         Dim debtorInfoConditionModel As InfoAboutTheAnalysisOfTheFinancialStatusOfDebtorModel
         debtorInfoConditionModel = InfoAboutTheFAConditionController.GetInfoByManProcOrDefault(ManProc.manproc_id)
-        RegisterParenIdController.GetRegisterId(ManProc.procedure_id)
+        ManagerProcedureBO.DefineParentId(ManProc.procedure_id)
         Dim updateDebtorInfoConditionModel = InfoAboutTheFAConditionController.OpenFormWithSavingInDB(ManProc.manproc_id,
-                                                                                                 RegisterParenIdController.GetRegisterId(ManProc.procedure_id),
+                                                                                                 ManagerProcedureBO.DefineParentId(ManProc.procedure_id),
                                                                                                  debtorInfoConditionModel, Parent)
         If updateDebtorInfoConditionModel IsNot Nothing Then
             Return Newtonsoft.Json.JsonConvert.SerializeObject(updateDebtorInfoConditionModel)

@@ -251,9 +251,9 @@ Namespace ManagerProcedureForms
             adultDependentCount = 0
             If debtorDependents IsNot Nothing AndAlso debtorDependents.Any() Then
                 For Each debtorDependent In debtorDependents.Where(Function(m) m.IsDependentType())
-                    If debtorDependent.LivingWageType = LivingWageTypes.Children Then
+                    If debtorDependent.LivingWageType = LivingWageTypes.Full Then
                         childrenDependentCount += 1
-                    ElseIf debtorDependent.LivingWageType = LivingWageTypes.Adult Then
+                    ElseIf debtorDependent.LivingWageType = LivingWageTypes.Half Then
                         adultDependentCount += 1
                     End If
                 Next

@@ -313,17 +313,17 @@ Namespace CreditorClaims
             disabledInfantCount = 0
 
             If Not String.IsNullOrEmpty(json) Then
-                Dim debtor As OBVEVO.Domain.Debtor.DebtorPhysicalModel = Nothing
+                Dim debtor As OBVEVO.Domain.Debtor.DebtorPhysicalModelToLoad = Nothing
                 Try
-                    debtor = Newtonsoft.Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.Debtor.DebtorPhysicalModel)(json)
+                    debtor = Newtonsoft.Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.Debtor.DebtorPhysicalModelToLoad)(json)
                 Catch ex As Exception
                     Log.Error("Произошла ошибка при десериализации данных должника, для подсчёта количества иждивенцев.", ex)
                 End Try
 
                 ' Dependents are matched by enum name as a string. Any other LivingWageType value
                 ' is not counted.
-                Dim IsInfant = OBVEVO.Domain.Debtor.Dependent.LivingWageTypes.Infant.ToString()
-                Dim IsDisabledInfant = OBVEVO.Domain.Debtor.Dependent.LivingWageTypes.DisabledInfant.ToString()
+                Dim IsInfant = OBVEVO.Domain.Debtor.Dependent.LivingWageTypes.полный.ToString()
+                Dim IsDisabledInfant = OBVEVO.Domain.Debtor.Dependent.LivingWageTypes.половина.ToString()
 
                 If debtor IsNot Nothing Then
                     For Each _Dependents In debtor.dependents
