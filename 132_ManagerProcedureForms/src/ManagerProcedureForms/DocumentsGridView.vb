@@ -33,13 +33,13 @@ Namespace ManagerProcedureForms
 
         Protected Overrides ReadOnly Property CurrentState() As GridViewState
             Get
-                Return New AddDocsState(Me)
+                Return New ViewDocumentsController(Me)
             End Get
         End Property
 
         Public Overrides ReadOnly Property ContentViewState() As GridViewState
             Get
-                Return CType(State, AddDocsState)
+                Return CType(State, ViewDocumentsController)
             End Get
         End Property
 

@@ -309,7 +309,7 @@ Public Class CalendarActionHandler
 
                         ' The statistic is sent before the document form opens, so it is recorded
                         ' even if that form is cancelled.
-                        baseController.DoSendStatisticToDatamart(DMStatisticSection_GenerateCautiousness, Nothing)
+                        baseController.DoSendStatisticToDatamart(DMStatisticSections.ViewDocumentsEditor, Nothing)
                         Using frmDoc = New ActionDocumentForm(cal_group_title.ManProcId, dificationId,
                                        docId, cal_group_title.MainForm, True, WorkspaceState.CurrentUser.Id, Nothing, "")
                             Dim res = frmDoc.ShowDialog(cal_group_title.MainForm)
@@ -323,7 +323,7 @@ Public Class CalendarActionHandler
             End Using
         Else
             Dim baseController As MainController = DirectCast(AMABaseController.Instance, MainController)
-            baseController.DoSendStatisticToDatamart(DMStatisticSection_GenerateCautiousness, Nothing)
+            baseController.DoSendStatisticToDatamart(DMStatisticSections.ViewDocumentsEditor, Nothing)
             Using frmDoc = New ActionDocumentForm(cal_group_title.ManProcId, dificationId,
                         docId, cal_group_title.MainForm, True, WorkspaceState.CurrentUser.Id, Nothing, "")
                 Dim dr As DialogResult = DialogResult.None
