@@ -173,7 +173,7 @@ Namespace ManagerProcedureForms
         Private Function ShowConsentDialog() As Boolean
             Dim res As Boolean = False
 
-            Using consentDialog = New DatamartConsentDialog()
+            Using consentDialog = New DatamartOfferForm()
 
                 ' Closing the dialog other than with OK counts as refusal, whatever the checkbox
                 ' shows.

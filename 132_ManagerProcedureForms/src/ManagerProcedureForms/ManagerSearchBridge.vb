@@ -593,7 +593,7 @@ Namespace ManagerProcedureForms
 				_form.Close()
 				_form.DialogResult = DialogResult.Cancel
 				WorkspaceState.InitializeLicense()
-				LicenseManager3.A(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
+				LicenseManager3.CheckActiveManagerCount(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
 			End If
 			Return _verifyConfirmCodeResult
 		End Function
@@ -1151,7 +1151,7 @@ Namespace ManagerProcedureForms
 				_form.Visible = False
 				_form.Close()
 				_form.DialogResult = DialogResult.Cancel
-				LicenseManager3.A(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
+				LicenseManager3.CheckActiveManagerCount(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
 			End If
 
 			Return _transferWorkplaceResult

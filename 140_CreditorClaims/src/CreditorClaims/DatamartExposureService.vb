@@ -4,7 +4,7 @@ Imports Newtonsoft.Json
 Imports gartaro.datamart
 Imports OBVEVO.Common
 Imports OBVEVO.Data
-Imports OBVEVO.CaseBook
+Imports OBVEVO.DataExchange
 
 Namespace CreditorClaims
 
@@ -528,7 +528,7 @@ Namespace CreditorClaims
 			transferSettings.SendKmForBidding = True
 			transferSettings.IsSendDebtorsDebt = False
 			transferSettings.LoadControlPersons = False
-			Dim transferForm = New OBVEVO.CaseBook.DataTransferForm.DataTransferForm(transferSettings)
+			Dim transferForm = New OBVEVO.DataExchange.DataTransferForm.DataTransferForm(transferSettings)
 			transferForm.ShowDialog(workspace.MainForm)
 		End Sub
 

@@ -564,7 +564,7 @@ Public Class ManagerSearchBridge
             _form.Close()
             _form.DialogResult = DialogResult.Cancel
             WorkspaceState.InitializeLicense()
-            LicenseManager.CheckManagersLimit(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
+            LicenseManager3.CheckActiveManagerCount(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
         End If
         Return _verifyCodeResult
     End Function
@@ -1179,7 +1179,7 @@ Public Class ManagerSearchBridge
             _form.Visible = False
             _form.Close()
             _form.DialogResult = DialogResult.Cancel
-            LicenseManager.CheckManagersLimit(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
+            LicenseManager3.CheckActiveManagerCount(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
         End If
         Return _transferResult
     End Function

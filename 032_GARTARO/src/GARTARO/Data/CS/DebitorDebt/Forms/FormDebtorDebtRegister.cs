@@ -11,7 +11,7 @@ using OBVEVO.Data.BO;
 using System.Text;
 
 using GARTARO.Common.CS;
-using GARTARO.Common.CS.AppCommands;
+using static GARTARO.Common.CS.AppCommands;
 using GARTARO.UserPermission;
 using OBVEVO.Domain.Logs;
 using GARTARO.Data.CS.DebitorDebt.Model;
@@ -20,8 +20,6 @@ using GARTARO.Data.CS.ActionLog.Controllers;
 using OBVEVO.Data;
 using OBVEVO.Analytics.Serialization;
 
-using GARTARO.Data.CS.ActionLog.DataLinks;
-using OBVEVO.Domain.Logs.DataLinks;
 
 using Interop.Mimelio.DebtorAnalytics;
 using Interop.Mimelio.DebtorAnalytics.Model;
