@@ -29,7 +29,7 @@ namespace AccountActions
         {
             Name = fileName;
             // New files get status Create; others start as None.
-            FileStatus = isCreate ? GARTARO.Data.CS.AttachedFile.FileStatus.Create : GARTARO.Data.CS.AttachedFile.FileStatus.None;
+            FileStatus = isCreate ? GARTARO.Data.CS.AttachedFile.FileStatus.Create : GARTARO.Data.CS.AttachedFile.FileStatus.NotChange;
         }
     }
 }

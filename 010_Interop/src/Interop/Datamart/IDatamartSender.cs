@@ -749,6 +749,14 @@ namespace Interop.Datamart
         РазделМайПроцедура_Отчеты_Утвердить_Один = 4401,
         РазделМайПроцедура_Отчеты_ОтправкаКредиторам = 4402,
         РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один = 4403,
-        РазделМайПроцедура_Отчеты_передан_АУ = 4404
+        РазделМайПроцедура_Отчеты_передан_АУ = 4404,
+        // r3h: 032's receivable form (FormDebtorDebtProps): sale income, exclusion, bidding preparation
+        LegalCase_Debtor_Debt_ClickRegisterProceeds = 8801,
+        Debtor_DebtFromAccountExclusionClick = 8802,
+        Debtor_DebtFromMassExlusionCheckbox = 8803,
+        Debtor_DebtFromNotIncludeInCommercialOffersCheckbox = 8804,
+        Debtor_BiddingPrepares_ProceduralStart = 8805,
+        Debtor_BiddingPrepares_StageProcessing = 8806,
+        ClickOpenHelpDebtorPrepareBidding = 8807
     }
 }

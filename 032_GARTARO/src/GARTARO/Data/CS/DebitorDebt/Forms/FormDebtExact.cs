@@ -5,7 +5,7 @@ using System.Windows.Forms;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.DBCommon;
+using static OBVEVO.Data.DBCommon;
 using OBVEVO.UIBase;
 using OBVEVO.WebForms.Helpers;
 
@@ -107,7 +107,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 
         public void OkForm(string json)
         {
-            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, this._manProcId, DMStatisticSections.DebtorDebtIssue_UpdateDebtExactFromJavascript, null);
+            DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, this._manProcId, DMStatisticSections.FormDebtExactSave, null);
 
 			_debtExact = DebtExactModel.GetDebtExact(json);
 

@@ -1,5 +1,5 @@
 using OBVEVO.Common.CS;
-using OBVEVO.Common.Util;
+using static OBVEVO.Common.Util;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.UIBase;
@@ -196,7 +196,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             // At this point the box has no text, so it starts at a formatted zero. The constructor
             // later overwrites it with the stored price.
             if (txtSoldSum.Text.Trim() == "")
-                txtSoldSum.Text = StringUtil.FormatCurrency(0);
+                txtSoldSum.Text = StringUtil.FormatCurrency(0d);
 
             ValidateControls(null, null);
         }

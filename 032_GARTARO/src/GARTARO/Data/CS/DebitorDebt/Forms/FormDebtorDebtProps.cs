@@ -4,7 +4,6 @@ using GARTARO.Data.CS.AttachedFile;
 using GARTARO.Data.CS.DebitorDebt.Model;
 using GARTARO.Domain;
 using GARTARO.Domain.DebtorDebt;
-using AMA.Reports.CS;
 using GARTARO.UserPermission;
 using AccountActions;
 using App.Contacts;
@@ -21,7 +20,6 @@ using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Domain.Logs;
 using OBVEVO.FM;
-using OBVEVO.FM.FileStore;
 using OBVEVO.WebForms;
 using OBVEVO.WebForms.Browsers;
 using OBVEVO.WebForms.Helpers;
@@ -39,7 +37,8 @@ using System.Net;
 using System.Text;
 using System.Web.Script.Serialization;
 using System.Windows.Forms;
-using TaskStatus = OBVEVO.Data.TaskStatus;
+using TaskStatus = GARTARO.Domain.TaskStatus;
+using DMStatisticSections = Interop.Datamart.DMStatisticSections;
 
 namespace GARTARO.Data.CS.DebitorDebt.Forms
 {
@@ -783,7 +782,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             _debitorDebtModel.HasMimelioSubscribe = m_DebtorDebtBridge.HasMimelioSubscribe;
             _debitorDebtModel.HasSupport = m_DebtorDebtBridge.HasSupportLicense;
 
-            _debitorDebtModel.HasOldDownloadedAnalyse = !m_row.Isanalyse_revisionNull() && m_row.analyse_revision > 0;
+            _debitorDebtModel.HasOldDownloadedAnalyse = !m_row.Isanalyse_revisionNull() && int.TryParse(m_row.analyse_revision, out var revision) && revision > 0;
 
             return JsonConvert.SerializeObject(_debitorDebtModel);
         }
@@ -844,7 +843,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             if (result == DialogResult.OK)
             {
                 DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, m_manProcId,
-                    DMStatisticSections.Debtor_DebtFromAccountSubtractionSaveClick, null);
+                    DMStatisticSections.FormDebtDeductSave, null);
 
                 return DebtDeductModelExtension.GetJson(fh.debtdeduct);
             }
@@ -1178,7 +1177,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                 if (!debtorDebt.Issum_debitedNull() && debtorDebt.sum_debited > 0 && currentSumm == 0)
                     debtorDebt.DebtStatus = (byte)TaskStatus.Done;
                 else
-                    debtorDebt.DebtStatus = (byte)TaskStatus.Open;
+                    debtorDebt.DebtStatus = (byte)TaskStatus.Opened;
                 debtorDebt.in_report = deserializedModel.inReport;
 
                 string mimelioData = deserializedModel.mimelioData;
@@ -1201,7 +1200,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                 string region = deserializedModel.region;
                 short? regionCode = GetRegionCode(region);
                 if (regionCode != null)
-                    debtorDebt.region_code = (short)regionCode;
+                    debtorDebt.region_code = regionCode.Value.ToString();
 
                 debtorDebt.recepients_to_all = deserializedModel.recepients.ToAll;
                 debtorDebt.recepients_to_pro = deserializedModel.recepients.ToSelectedPro;
@@ -1508,7 +1507,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                     var isChanged = IsDebtorDebtChanged(model);//проверка данных
                     // Any file marked as created or deleted in the page counts as a pending file
                     // change.
-                    var fileListChanged = model.fileList.Any(eColumn => eColumn.FileStatus != FileStatus.None); //проверка файлов
+                    var fileListChanged = model.fileList.Any(eColumn => eColumn.FileStatus != FileStatus.NotChange); //проверка файлов
 
                     if (isChanged | fileListChanged)
                     {
@@ -1676,7 +1675,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
         {
             ExposureRecipients currentData = javaScriptSerializer.Deserialize<ExposureRecipients>(recepientsData);
 
-            using (FormExposure formExposure = new FormExposure())
+            using (App.Browser.ExposureSettingsForm formExposure = new App.Browser.ExposureSettingsForm())
             {
 
                 // Settings are fetched once and reused for later calls. for_start and the added
@@ -1684,8 +1683,8 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                 if (_settings == null)
                     _settings = m_DebtorDebtBridge.GetExposureSettings();
 
-                formExposure.Settings = _settings;
-                formExposure.Settings.for_start = true;
+                formExposure.settings = _settings;
+                formExposure.settings.for_start = true;
 
                 // Добавить одного или больше существующих получателей
                 if (currentData.SelectedPro != null && currentData.SelectedPro.Count > 0)
@@ -1694,19 +1693,19 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                     {
                         // Recipients already present by id are not added again, which prevents
                         // duplicates in the cached list.
-                        if (formExposure.Settings.recipients.FirstOrDefault(eColumn => eColumn.id == pro.id) == null)
-                            formExposure.Settings.recipients.Add(pro);
+                        if (formExposure.settings.recipients.FirstOrDefault(eColumn => eColumn.id == pro.id) == null)
+                            formExposure.settings.recipients.Add(pro);
                     }
                 }
 
                 // Обновление списка получателей
-                formExposure.DataLoad(currentData);
+                formExposure.LoadRecipients(currentData);
 
                 // Открыть список получателей
                 if (formExposure.ShowDialog(this) == DialogResult.OK)
                 {
                     ExposureRecipients result = new ExposureRecipients();
-                    formExposure.DataSave(result);
+                    formExposure.SaveRecipients(result);
                     return javaScriptSerializer.Serialize(result);
                 }
 
@@ -1723,13 +1722,13 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             // A JSON "null" or empty input is treated as no classes selected.
             if (currentData == null)
                 currentData = new List<Efrsb_property_class>();
-            using (FormChooseEfrsbClasses formChooseEfrsbClasses = new FormChooseEfrsbClasses())
+            using (App.Clients.ItemsBrowserForm formChooseEfrsbClasses = new App.Clients.ItemsBrowserForm())
             {
-                formChooseEfrsbClasses.DataLoad(currentData);
+                formChooseEfrsbClasses.SetItems(currentData);
                 if (formChooseEfrsbClasses.ShowDialog() == DialogResult.OK)
                 {
                     List<Efrsb_property_class> list = new List<Efrsb_property_class>();
-                    formChooseEfrsbClasses.DataSave(list);
+                    formChooseEfrsbClasses.CopyItemsTo(list);
                     return javaScriptSerializer.Serialize(list);
                 }
 
@@ -1816,9 +1815,9 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 
         }
 
-        public void OpenRsitRu()
+        public void OpenDordadorRu()
         {
-            m_DebtorDebtBridge.OpenRsitRu();
+            m_DebtorDebtBridge.OpenDordadorRu();
         }
 
         public void OpenPrepareBiddingInstruction()
@@ -1840,7 +1839,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             DeptorDebtsBO.Update(_ds, null);
             // The action log is written only after DeptorDebtsBO.Update returns. An exception in
             // the update skips the log entry, and the snapshot stays as it was.
-            ActionLogController.TrySaveDebtorDebtInfoInDB(m_manProcId, m_userId, ActionType.AddOrUpdate, _row, m_SaveRow);
+            ActionLogController.TrySaveDebtorDebtInfoInDB(m_manProcId, m_userId, ActionType.EditRecord, _row, m_SaveRow);
 
 
             // The snapshot is reset after every save. The next log entry then holds only changes

@@ -362,13 +362,13 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                     // run only after it is stored.
                     DeptorDebtsBO.Create(debitorDebtDs);
 
-                    ActionLogController.TrySaveDebtorDebtInfoInDB(_manProcId, _userId, ActionType.Create, debitorDebtRow, null);
+                    ActionLogController.TrySaveDebtorDebtInfoInDB(_manProcId, _userId, ActionType.CreateRecord, debitorDebtRow, null);
                     _debtorBridge.SendStatisticsToDatamartCreateDebtorDebt();
                 }
                 else
                 {
                     DeptorDebtsBO.Update(debitorDebtDs);
-                    ActionLogController.TrySaveDebtorDebtInfoInDB(_manProcId, _userId, ActionType.Edit, debitorDebtRow, _debitor_old_row);
+                    ActionLogController.TrySaveDebtorDebtInfoInDB(_manProcId, _userId, ActionType.EditRecord, debitorDebtRow, _debitor_old_row);
 
                     // The summary line and sum come from the raw strings the page sent, not from
                     // the parsed row, and are set only on the edit path.
@@ -423,7 +423,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                     short regionCode = 0;
                     if (Int16.TryParse(code, out regionCode))
                     {
-                        debitorDebtRow.region_code = regionCode;
+                        debitorDebtRow.region_code = regionCode.ToString();
                     }
                 }
             }
@@ -509,7 +509,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                             }
 
                         },
-                    Debtor = new Debtor
+                    Debtor = new Interop.Mimelio.DebtorAnalytics.Model.Debtor
                     {
                         FullName = _debtorRow.fullname,
                         Inn = _debtorRow.IsinnNull() ? string.Empty : _debtorRow.inn,

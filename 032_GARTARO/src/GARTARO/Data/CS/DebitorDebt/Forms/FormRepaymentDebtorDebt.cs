@@ -3,17 +3,14 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using OBVEVO.Controls;
 using OBVEVO.Data;
 using System.Runtime.InteropServices;
 using OBVEVO.WebForms.Interfaces.BrowsersExternal.BankruptyDebt;
 using OBVEVO.WebForms.Helpers;
-using OBVEVO.WebForms.Forms.BrowsersExternal;
 using OBVEVO.WebForms;
 using OBVEVO.WebForms.Forms;
 using OBVEVO.Common;
 using OBVEVO.Analytics;
-using OBVEVO.Common.Converter;
 using OBVEVO.UIBase;
 using GARTARO.Data.CS.DebitorDebt.Model;
 

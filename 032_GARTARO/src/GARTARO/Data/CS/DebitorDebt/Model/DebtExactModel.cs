@@ -58,7 +58,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Model
                 {
                     exactInfo.ExactDate = linkedTransaction.payment_date;
                 }
-                exactInfo.Amount = linkedTransaction.amount;
+                exactInfo.Amount = (double)linkedTransaction.amount;
                 exactInfo.TransactionId = linkedTransaction.transaction_id;
 
                 totalTransactionAmount += exactInfo.Amount;
@@ -140,7 +140,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Model
                 ExactInfo exactInfo = new ExactInfo();
                 exactInfo.ExactDate = transaction.PaymentDate;
                 exactInfo.TransactionId = transaction.TransactionId;
-                exactInfo.Amount = transaction.Amount;
+                exactInfo.Amount = (double)transaction.Amount;
                 exactList.Add(exactInfo);
             }
             return exactList;

@@ -26,7 +26,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Model
         /// </summary>
         /// <param name="transactions">Список выбранных транзакций.</param>
         /// <returns>Список транзакций, относящихся к погашению дебиторской задолженности.</returns>
-        public static IEnumerable<RepaynmentInfo> GetRepaynmentInfoList(IEnumerable<TransactionInfo> transactions)
+        public static IEnumerable<RepaynmentInfo> GetRepaynmentInfoList(this IEnumerable<TransactionInfo> transactions)
         {
             // Builds repayments from the transactions the user ticked; unticked ones are skipped
             // and an empty input gives an empty list.

@@ -367,7 +367,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Reports
             bool isPhysical = DeptorBO.IsPhysical(debtorRow);
             if (isPhysical)
             {
-                name = DeclensionUtils.GetFullName(DebtorDeclension.GetNameDeclension(debtorRow, null, null), Padezh.RodPad);
+                name = DeclensionUtils.GetFullName(DebtorDeclension.GetNameDeclension(debtorRow, null, null), Padezh.Genitive);
             }
             headerBuilder.AppendFormat("Сводный анализ дебиторской задолженности перед {0} на {1}", WebUtility.HtmlEncode(name), DateTime.Now.ToShortDateString());
             headerBuilder.Append("</h3>");
@@ -409,7 +409,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Reports
             }
             else
             {
-                headerBuilder.AppendFormat("Основной ОКВЭД: {0}", WebUtility.HtmlEncode(debtorRow.okved));
+                headerBuilder.AppendFormat("Основной ОКВЭД: {0}", WebUtility.HtmlEncode(Convert.ToString(debtorRow.okved)));
             }
 
             headerBuilder.Append("</div>");
