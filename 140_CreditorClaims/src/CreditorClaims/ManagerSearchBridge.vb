@@ -229,7 +229,7 @@ Public Class ManagerSearchBridge
                 _form.DialogResult = DialogResult.None
                 Return
             End If
-            Dim eEfrsbSetting1 As New managers(_searchModel.efrsb_numb.Trim(), _searchModel.fio.Trim(), New List(Of procedure), source_manager.GALRIRIX_MAIN)
+            Dim eEfrsbSetting1 As New managers(_searchModel.efrsb_numb.Trim(), _searchModel.fio.Trim(), New List(Of procedure), source_manager.ama_pro_licenses)
             Dim eEfrsbSetting2 = LicenseManager.GetLicense(eEfrsbSetting1, _searchModel.email, _searchModel.phone, "FormManagerSearch")
             If eEfrsbSetting2 IsNot Nothing And eEfrsbSetting2.license_unpacked IsNot Nothing Then
                 ' CurrentLicense must be assigned before the record and auto-login steps below,
@@ -564,7 +564,7 @@ Public Class ManagerSearchBridge
             _form.Close()
             _form.DialogResult = DialogResult.Cancel
             WorkspaceState.InitializeLicense()
-            LicenseManager.CheckManagersLimit(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
+            LicenseManager3.CheckActiveManagerCount(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
         End If
         Return _verifyCodeResult
     End Function
@@ -855,7 +855,7 @@ Public Class ManagerSearchBridge
         Dim license = aj1.EndInvoke(ab1)
 
         ' Built before the Try, from the page's fio and register number.
-        Dim kuk As New managers(ayk.efrsb_numb.Trim(), ayk.fio.Trim(), New List(Of procedure), source_manager.GALRIRIX_MAIN)
+        Dim kuk As New managers(ayk.efrsb_numb.Trim(), ayk.fio.Trim(), New List(Of procedure), source_manager.ama_pro_licenses)
 
         Try
             If license IsNot Nothing And license.license_unpacked IsNot Nothing Then
@@ -1179,7 +1179,7 @@ Public Class ManagerSearchBridge
             _form.Visible = False
             _form.Close()
             _form.DialogResult = DialogResult.Cancel
-            LicenseManager.CheckManagersLimit(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
+            LicenseManager3.CheckActiveManagerCount(LicenseManager2.CurrentLicense.active_manager_count, String.Empty, _form)
         End If
         Return _transferResult
     End Function
