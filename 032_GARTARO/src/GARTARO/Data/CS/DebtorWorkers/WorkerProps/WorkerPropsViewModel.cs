@@ -1,4 +1,3 @@
-using GARTARO.Data.CS.DebtorEFRSB.Data;
 using GARTARO.Data.CS.DebtorWorkers.BO;
 using GARTARO.Data.CS.DebtorWorkers.Commands;
 using GARTARO.Data.CS.DebtorWorkers.Models;
