@@ -377,7 +377,7 @@ Partial Public Class AccountTransactionForm
     End If
 
     If ClaimWorkflow.IsSpecialProcedureType(CByte(Me._claimQueue)) Then
-      Dim frm As New ClaimEditorForm(Me._curClaimId, Me._manProcId, False, False, False, Me.GetTransactionIdForLinkedClaim)
+      Dim frm As New CreditorClaimForm(Me._curClaimId, Me._manProcId, False, False, False, Me.GetTransactionIdForLinkedClaim)
       frm.SelectTabOnLoadForm = frm.GetHistTabName
       frm.ShowDialog(Me)
 
@@ -386,8 +386,8 @@ Partial Public Class AccountTransactionForm
       Dim dmRegistry As New CreditorRegistryDS()
       dmRegistry.Merge(Me.GetCreditorRegistryDS)
 
-      Dim infoProvider As New ClaimEditDialog.SaveOptionsHolder()
-      infoProvider.SetBehavior(ClaimEditDialog.SaveOption.DontSaveInDB)
+      Dim infoProvider As New ClaimEditForm.FormSettingsHolder()
+      infoProvider.AddFlag(ClaimEditForm.SaveFlags.DontSaveInDB)
 
       Dim transactionIdForLinkedClaim As Guid = Me.GetTransactionIdForLinkedClaim
       Dim rowTransaction = GetCreditorRegistryDS.CreditorClaimHistory.Where(Function(row) row.RowState <> DataRowState.Deleted).FirstOrDefault(AddressOf Me.HasLinkedOutcome)

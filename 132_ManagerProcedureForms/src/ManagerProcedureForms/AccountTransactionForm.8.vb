@@ -449,7 +449,7 @@ Partial Public Class AccountTransactionForm
                 (Me.GetCreditorRegistryDS.CreditorClaim.Count > 0) AndAlso
                     (Not OBVEVO.Data.BO.UserBO.GetById(WorkspaceState.CurrentUser.Id).User(0).open_create_form_claim_cur) Then
 
-                Dim frm As New ClaimEditDialog(Me.GetCreditorRegistryDS.CreditorClaim(0), _manProcId, False)
+                Dim frm As New ClaimEditForm(Me.GetCreditorRegistryDS.CreditorClaim(0), _manProcId, False)
 
                 frm.ShowDialog()
             End If

@@ -1,0 +1,22 @@
+''' <summary>The budget's own kinds of lines (BudgetItemType rows that are not custom).</summary>
+Partial Module DBCommon
+
+    ''' <summary>
+    ''' The budget line kinds the budget screens look up by name. The return of debtors' money is
+    ''' named three ways by the callers; the number 30 is the one the name _30_Debitorka gives.
+    ''' </summary>
+    Public Enum BudgetItemType
+        Возврат_от_дебитора = 30
+        _30_Debitorka = Возврат_от_дебитора
+        InvestorPayments = Возврат_от_дебитора
+    End Enum
+
+    ''' <summary>The BudgetItemType.name of a kind: its first name, with spaces for the underscores.</summary>
+    Public Function ItemTypeName(ByVal type As BudgetItemType) As String
+        Select Case type
+            Case BudgetItemType.Возврат_от_дебитора
+                Return NameOf(BudgetItemType.Возврат_от_дебитора).Replace("_"c, " "c)
+        End Select
+        Return String.Empty
+    End Function
+End Module
