@@ -151,7 +151,7 @@ Public Class MassPaymentAccounts
         Dim str = String.Empty
 
         Using deptorAccountForm As New FormDebtorAccount(CreditorClaims.LicenseManager2.CurrentLicense.license_id, CreditorClaims.WorkspaceState.MaxSupportDate, bridge, deptorAccounts, managerProcedureId, debtorId, CreditorClaims.WorkspaceState.CurrentUser.Id, False, False, False)
-            deptorAccountForm.FormSettings = New FormDebtorAccount.FormFormDebtorAccountSetting(FormDebtorAccount.FormSettingFlag.BANK_NAME Or FormDebtorAccount.FormSettingFlag.BANK_ACCOUNT_PURPOSE Or FormDebtorAccount.FormSettingFlag.BANK_ACCOUNT Or FormDebtorAccount.FormSettingFlag.BANK_ACCOUNT_END)
+            deptorAccountForm.FormSettings = New FormDebtorAccount.FormFormDebtorAccountSetting(FormDebtorAccount.FormSettingFlag.IsBlockPurpiseSelectionAll)
             Dim newAccount As DeptorAccountDS.DeptorAccountRow = deptorAccounts.DeptorAccount.NewRow()
             ' Preset the purpose from isMain: 1 for main, 0 otherwise, matching the account_type
             ' values that GetSql loads.

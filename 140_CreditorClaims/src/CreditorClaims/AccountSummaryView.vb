@@ -666,6 +666,11 @@ Partial Public Class AccountSummaryView
         End If
     End Sub
 
+    ''' <summary>A click on a balance header opens the accounts filter, as the filter link does.</summary>
+    Private Sub BalanceViewGrid_AllAccountsFilterChanged(ByVal sender As Object, e As EventArgs)
+        Controller.DoCommand("OpenFormAccountSummaryFiltersDialog")
+    End Sub
+
     Private Sub lnkAccountSummaryFilters_LinkClicked(ByVal sender As Object, e As EventArgs)
         Controller.DoCommand("OpenFormAccountSummaryFiltersDialog")
     End Sub

@@ -345,6 +345,10 @@ Partial Public Class InternalDS
         
         Private columnnotes As System.Data.DataColumn
         
+        Private columnop As System.Data.DataColumn
+        
+        Private columninreport As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "AccountingAll"
@@ -470,6 +474,18 @@ Partial Public Class InternalDS
             End Get
         End Property
         
+        Public ReadOnly Property opColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnop
+            End Get
+        End Property
+        
+        Public ReadOnly Property inreportColumn() As System.Data.DataColumn
+            Get
+                Return Me.columninreport
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As AccountingAllRow
             Get
                 Return CType(Me.Rows(index),AccountingAllRow)
@@ -488,9 +504,9 @@ Partial Public Class InternalDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddAccountingAllRow(ByVal _subcategory As String, ByVal account_id As System.Guid, ByVal amount As Decimal, ByVal balance As Decimal, ByVal category As String, ByVal deptor_account_id As System.Guid, ByVal docnum As String, ByVal income_is_confirmed As Boolean, ByVal outcome_is_confirmed As Boolean, ByVal payer As String, ByVal payment_date As Date, ByVal transaction_date As Date, ByVal transaction_type As Integer, ByVal is_outcome_on_procedure As Boolean, ByVal notes As String) As AccountingAllRow
+        Public Overloads Function AddAccountingAllRow(ByVal _subcategory As String, ByVal account_id As System.Guid, ByVal amount As Decimal, ByVal balance As Decimal, ByVal category As String, ByVal deptor_account_id As System.Guid, ByVal docnum As String, ByVal income_is_confirmed As Boolean, ByVal outcome_is_confirmed As Boolean, ByVal payer As String, ByVal payment_date As Date, ByVal transaction_date As Date, ByVal transaction_type As Integer, ByVal is_outcome_on_procedure As Boolean, ByVal notes As String, ByVal op As String, ByVal inreport As Boolean) As AccountingAllRow
             Dim rowAccountingAllRow As AccountingAllRow = CType(Me.NewRow,AccountingAllRow)
-            rowAccountingAllRow.ItemArray = New Object() {_subcategory, account_id, amount, balance, category, deptor_account_id, docnum, income_is_confirmed, outcome_is_confirmed, payer, payment_date, transaction_date, transaction_type, is_outcome_on_procedure, notes}
+            rowAccountingAllRow.ItemArray = New Object() {_subcategory, account_id, amount, balance, category, deptor_account_id, docnum, income_is_confirmed, outcome_is_confirmed, payer, payment_date, transaction_date, transaction_type, is_outcome_on_procedure, notes, op, inreport}
             Me.Rows.Add(rowAccountingAllRow)
             Return rowAccountingAllRow
         End Function
@@ -520,6 +536,8 @@ Partial Public Class InternalDS
             Me.columntransaction_type = Me.Columns("transaction_type")
             Me.columnis_outcome_on_procedure = Me.Columns("is_outcome_on_procedure")
             Me.columnnotes = Me.Columns("notes")
+            Me.columnop = Me.Columns("op")
+            Me.columninreport = Me.Columns("inreport")
         End Sub
         
         Private Sub InitClass()
@@ -553,6 +571,10 @@ Partial Public Class InternalDS
             Me.Columns.Add(Me.columnis_outcome_on_procedure)
             Me.columnnotes = New System.Data.DataColumn("notes", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnnotes)
+            Me.columnop = New System.Data.DataColumn("op", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnop)
+            Me.columninreport = New System.Data.DataColumn("inreport", GetType(Boolean), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columninreport)
         End Sub
         
         Public Function NewAccountingAllRow() As AccountingAllRow
@@ -806,6 +828,32 @@ Partial Public Class InternalDS
             End Set
         End Property
         
+        Public Property op() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccountingAll.opColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccountingAll.opColumn) = value
+            End Set
+        End Property
+        
+        Public Property inreport() As Boolean
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccountingAll.inreportColumn),Boolean)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccountingAll.inreportColumn) = value
+            End Set
+        End Property
+        
         Public Function Is_subcategoryNull() As Boolean
             Return Me.IsNull(Me.tableAccountingAll._subcategoryColumn)
         End Function
@@ -924,6 +972,22 @@ Partial Public Class InternalDS
         
         Public Sub SetnotesNull()
             Me(Me.tableAccountingAll.notesColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function IsopNull() As Boolean
+            Return Me.IsNull(Me.tableAccountingAll.opColumn)
+        End Function
+        
+        Public Sub SetopNull()
+            Me(Me.tableAccountingAll.opColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function IsinreportNull() As Boolean
+            Return Me.IsNull(Me.tableAccountingAll.inreportColumn)
+        End Function
+        
+        Public Sub SetinreportNull()
+            Me(Me.tableAccountingAll.inreportColumn) = System.Convert.DBNull
         End Sub
     End Class
     
@@ -2649,6 +2713,10 @@ Partial Public Class InternalDS
         
         Private columntransaction_type As System.Data.DataColumn
         
+        Private columnamount As System.Data.DataColumn
+        
+        Private columncategory As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "AccountingSummary"
@@ -2714,6 +2782,18 @@ Partial Public Class InternalDS
             End Get
         End Property
         
+        Public ReadOnly Property amountColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnamount
+            End Get
+        End Property
+        
+        Public ReadOnly Property categoryColumn() As System.Data.DataColumn
+            Get
+                Return Me.columncategory
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As AccountingSummaryRow
             Get
                 Return CType(Me.Rows(index),AccountingSummaryRow)
@@ -2732,9 +2812,9 @@ Partial Public Class InternalDS
             Me.Rows.Add(row)
         End Sub
         
-        Public Overloads Function AddAccountingSummaryRow(ByVal account_name As String, ByVal outcome_is_confirmed As Boolean, ByVal payer As String, ByVal transaction_id As System.Guid, ByVal transaction_type As Integer) As AccountingSummaryRow
+        Public Overloads Function AddAccountingSummaryRow(ByVal account_name As String, ByVal outcome_is_confirmed As Boolean, ByVal payer As String, ByVal transaction_id As System.Guid, ByVal transaction_type As Integer, ByVal amount As Decimal, ByVal category As String) As AccountingSummaryRow
             Dim rowAccountingSummaryRow As AccountingSummaryRow = CType(Me.NewRow,AccountingSummaryRow)
-            rowAccountingSummaryRow.ItemArray = New Object() {account_name, outcome_is_confirmed, payer, transaction_id, transaction_type}
+            rowAccountingSummaryRow.ItemArray = New Object() {account_name, outcome_is_confirmed, payer, transaction_id, transaction_type, amount, category}
             Me.Rows.Add(rowAccountingSummaryRow)
             Return rowAccountingSummaryRow
         End Function
@@ -2754,6 +2834,8 @@ Partial Public Class InternalDS
             Me.columnpayer = Me.Columns("payer")
             Me.columntransaction_id = Me.Columns("transaction_id")
             Me.columntransaction_type = Me.Columns("transaction_type")
+            Me.columnamount = Me.Columns("amount")
+            Me.columncategory = Me.Columns("category")
         End Sub
         
         Private Sub InitClass()
@@ -2767,6 +2849,10 @@ Partial Public Class InternalDS
             Me.Columns.Add(Me.columntransaction_id)
             Me.columntransaction_type = New System.Data.DataColumn("transaction_type", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntransaction_type)
+            Me.columnamount = New System.Data.DataColumn("amount", GetType(Decimal), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnamount)
+            Me.columncategory = New System.Data.DataColumn("category", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columncategory)
         End Sub
         
         Public Function NewAccountingSummaryRow() As AccountingSummaryRow
@@ -2890,6 +2976,32 @@ Partial Public Class InternalDS
             End Set
         End Property
         
+        Public Property amount() As Decimal
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccountingSummary.amountColumn),Decimal)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccountingSummary.amountColumn) = value
+            End Set
+        End Property
+        
+        Public Property category() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccountingSummary.categoryColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccountingSummary.categoryColumn) = value
+            End Set
+        End Property
+        
         Public Function Isaccount_nameNull() As Boolean
             Return Me.IsNull(Me.tableAccountingSummary.account_nameColumn)
         End Function
@@ -2928,6 +3040,22 @@ Partial Public Class InternalDS
         
         Public Sub Settransaction_typeNull()
             Me(Me.tableAccountingSummary.transaction_typeColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function IsamountNull() As Boolean
+            Return Me.IsNull(Me.tableAccountingSummary.amountColumn)
+        End Function
+        
+        Public Sub SetamountNull()
+            Me(Me.tableAccountingSummary.amountColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function IscategoryNull() As Boolean
+            Return Me.IsNull(Me.tableAccountingSummary.categoryColumn)
+        End Function
+        
+        Public Sub SetcategoryNull()
+            Me(Me.tableAccountingSummary.categoryColumn) = System.Convert.DBNull
         End Sub
     End Class
     

@@ -2,14 +2,17 @@ Namespace InternalDSTableAdapters
 
     ''' <summary>
     ''' Reads the accounting views of a procedure (InternalDS tables AccountingAll, AccountingIncome,
-    ''' AccountingOutcome, AccountingSummary): its accounts' operations with the account's name.
+    ''' AccountingOutcome, AccountingSummary): its accounts' operations with the account's name,
+    ''' its inreport flag and the operation's name (op) by transaction_type.
     ''' Amounts are as stored: incomes positive, expenses negative, the two legs of a transfer
     ''' with opposite signs. The tables use the plain table names, as users' filters do.
     ''' </summary>
     Public Class AccountingTableAdapter
         Inherits TableAdapterBase
 
-        Public Const SelectText As String = "SELECT AccountTransaction.*, AccountTransaction.subcategory AS _subcategory, Account.account_name" &
+        Public Const SelectText As String = "SELECT AccountTransaction.*, AccountTransaction.subcategory AS _subcategory, Account.account_name, Account.inreport," &
+            " CASE AccountTransaction.transaction_type WHEN 1 THEN 'Доход' WHEN 2 THEN 'Расход' WHEN 3 THEN 'Перенос денежных средств'" &
+            " WHEN 4 THEN 'Корректировка' WHEN 5 THEN 'Начальное сальдо' END AS op" &
             " FROM AccountTransaction INNER JOIN Account ON Account.account_id = AccountTransaction.account_id"
 
         ''' <summary>The operations of a procedure, of one of its accounts (all for Guid.Empty); @p0, @p1.</summary>
