@@ -727,7 +727,7 @@ Partial Public Class AccountSummaryView
     Private Sub pnlChangeBalanceDate_CurrentDateChanged(sender As Object, e As EventArgs)
         Dim statisticsController = CType(AMABaseController.Instance, MainController)
         If _prevViewDossierId <> Guid.Empty Then
-            statisticsController.SendDatamartStatistic(_inn, _ogrn, _snils, Interop.Datamart.DMStatisticSections.AccountingSummary)
+            statisticsController.SendDatamartStatistic(_inn, _ogrn, _snils, Interop.Datamart.DMStatisticSections.AccountTransactionChangeBalanceDate)
         End If
         CurrentDateChanged(pnlChangeBalanceDate.CurrentDate)
     End Sub

@@ -215,6 +215,12 @@ Partial Public Class DeptorAccountDS
         
         Private columnstarting_balance As System.Data.DataColumn
         
+        Private columnobject_type As System.Data.DataColumn
+        
+        Private columnmain_account As System.Data.DataColumn
+        
+        Private columnaccount_is_main As System.Data.DataColumn
+        
         Public Sub New()
             MyBase.New()
             Me.TableName = "DeptorAccount"
@@ -400,6 +406,24 @@ Partial Public Class DeptorAccountDS
             End Get
         End Property
         
+        Public ReadOnly Property object_typeColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnobject_type
+            End Get
+        End Property
+        
+        Public ReadOnly Property main_accountColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnmain_account
+            End Get
+        End Property
+        
+        Public ReadOnly Property account_is_mainColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnaccount_is_main
+            End Get
+        End Property
+        
         Public Default ReadOnly Property Item(ByVal index As Integer) As DeptorAccountRow
             Get
                 Return CType(Me.Rows(index),DeptorAccountRow)
@@ -443,9 +467,9 @@ Partial Public Class DeptorAccountDS
                     ByVal is_blocked As Boolean,  _
                     ByVal is_close As Boolean,  _
                     ByVal open_date As Date,  _
-                    ByVal starting_balance As Double) As DeptorAccountRow
+                    ByVal starting_balance As Double, ByVal object_type As Integer, ByVal main_account As Boolean, ByVal account_is_main As Boolean) As DeptorAccountRow
             Dim rowDeptorAccountRow As DeptorAccountRow = CType(Me.NewRow,DeptorAccountRow)
-            rowDeptorAccountRow.ItemArray = New Object() {_bank_name, account, account_contact_id, account_form, account_note, account_type, balance_on_date, bank_a_address, bank_city, bank_fullname, bank_inn, bank_post_index, bank_region1, blocked_date, category, close_date, deptor, deptor_account_id, deptor_id, id, is_active, is_blocked, is_close, open_date, starting_balance}
+            rowDeptorAccountRow.ItemArray = New Object() {_bank_name, account, account_contact_id, account_form, account_note, account_type, balance_on_date, bank_a_address, bank_city, bank_fullname, bank_inn, bank_post_index, bank_region1, blocked_date, category, close_date, deptor, deptor_account_id, deptor_id, id, is_active, is_blocked, is_close, open_date, starting_balance, object_type, main_account, account_is_main}
             Me.Rows.Add(rowDeptorAccountRow)
             Return rowDeptorAccountRow
         End Function
@@ -485,6 +509,9 @@ Partial Public Class DeptorAccountDS
             Me.columnis_close = Me.Columns("is_close")
             Me.columnopen_date = Me.Columns("open_date")
             Me.columnstarting_balance = Me.Columns("starting_balance")
+            Me.columnobject_type = Me.Columns("object_type")
+            Me.columnmain_account = Me.Columns("main_account")
+            Me.columnaccount_is_main = Me.Columns("account_is_main")
         End Sub
         
         Private Sub InitClass()
@@ -538,6 +565,12 @@ Partial Public Class DeptorAccountDS
             Me.Columns.Add(Me.columnopen_date)
             Me.columnstarting_balance = New System.Data.DataColumn("starting_balance", GetType(Double), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnstarting_balance)
+            Me.columnobject_type = New System.Data.DataColumn("object_type", GetType(Integer), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnobject_type)
+            Me.columnmain_account = New System.Data.DataColumn("main_account", GetType(Boolean), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnmain_account)
+            Me.columnaccount_is_main = New System.Data.DataColumn("account_is_main", GetType(Boolean), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnaccount_is_main)
         End Sub
         
         Public Function NewDeptorAccountRow() As DeptorAccountRow
@@ -921,6 +954,45 @@ Partial Public Class DeptorAccountDS
             End Set
         End Property
         
+        Public Property object_type() As Integer
+            Get
+                Try 
+                    Return CType(Me(Me.tableDeptorAccount.object_typeColumn),Integer)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableDeptorAccount.object_typeColumn) = value
+            End Set
+        End Property
+        
+        Public Property main_account() As Boolean
+            Get
+                Try 
+                    Return CType(Me(Me.tableDeptorAccount.main_accountColumn),Boolean)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableDeptorAccount.main_accountColumn) = value
+            End Set
+        End Property
+        
+        Public Property account_is_main() As Boolean
+            Get
+                Try 
+                    Return CType(Me(Me.tableDeptorAccount.account_is_mainColumn),Boolean)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableDeptorAccount.account_is_mainColumn) = value
+            End Set
+        End Property
+        
         Public Function Is_bank_nameNull() As Boolean
             Return Me.IsNull(Me.tableDeptorAccount._bank_nameColumn)
         End Function
@@ -1119,6 +1191,30 @@ Partial Public Class DeptorAccountDS
         
         Public Sub Setstarting_balanceNull()
             Me(Me.tableDeptorAccount.starting_balanceColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isobject_typeNull() As Boolean
+            Return Me.IsNull(Me.tableDeptorAccount.object_typeColumn)
+        End Function
+        
+        Public Sub Setobject_typeNull()
+            Me(Me.tableDeptorAccount.object_typeColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Ismain_accountNull() As Boolean
+            Return Me.IsNull(Me.tableDeptorAccount.main_accountColumn)
+        End Function
+        
+        Public Sub Setmain_accountNull()
+            Me(Me.tableDeptorAccount.main_accountColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isaccount_is_mainNull() As Boolean
+            Return Me.IsNull(Me.tableDeptorAccount.account_is_mainColumn)
+        End Function
+        
+        Public Sub Setaccount_is_mainNull()
+            Me(Me.tableDeptorAccount.account_is_mainColumn) = System.Convert.DBNull
         End Sub
     End Class
     

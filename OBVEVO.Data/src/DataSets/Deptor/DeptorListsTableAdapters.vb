@@ -6,7 +6,8 @@ Namespace DeptorAccountDSTableAdapters
 
     ''' <summary>
     ''' Reads the debtor's bank accounts with the bank's name and address (from the bank contact,
-    ''' account_contact_id) and the debtor's name, and writes DeptorAccount rows.
+    ''' account_contact_id) and the debtor's name, and writes DeptorAccount rows. Every row's owner
+    ''' is a debtor (object_type), and main_account/account_is_main tell the accounts appointed main.
     ''' </summary>
     Public Class DeptorAccountTableAdapter
         Inherits TableAdapterBase
@@ -14,7 +15,9 @@ Namespace DeptorAccountDSTableAdapters
         Private Shared ReadOnly SelectText As String =
             "SELECT DA.*, " & CreditorRegistryDSTableAdapters.RegistrySql.ContactName("C") & " AS _bank_name, " &
             CreditorRegistryDSTableAdapters.RegistrySql.ContactName("C") & " AS bank_fullname, C.inn AS bank_inn, C.post_index AS bank_post_index, " &
-            "C.region1 AS bank_region1, C.city AS bank_city, C.a_address AS bank_a_address, D.name AS deptor " &
+            "C.region1 AS bank_region1, C.city AS bank_city, C.a_address AS bank_a_address, D.name AS deptor, " &
+            CStr(DBCommon.AccountOwnerObjectType_Deptor) & " AS object_type, COALESCE(DA.account_type = " & CStr(CInt(DBCommon.AccountTypeEnum.Main)) & ", FALSE) AS main_account, " &
+            "COALESCE(DA.account_type = " & CStr(CInt(DBCommon.AccountTypeEnum.Main)) & ", FALSE) AS account_is_main " &
             "FROM (DeptorAccount AS DA LEFT JOIN Contact AS C ON C.contact_id = DA.account_contact_id) " &
             "LEFT JOIN Deptor AS D ON D.deptor_id = DA.deptor_id"
 

@@ -1,0 +1,9 @@
+''' <summary>Who owns a bank account the accounting forms list.</summary>
+Partial Module DBCommon
+
+    ''' <summary>
+    ''' The owner kind of a debtor's account (DeptorAccount rows, object_type). The sources give no
+    ''' number; 1 is taken, as the debtor is the only owner DeptorAccount holds.
+    ''' </summary>
+    Public Const AccountOwnerObjectType_Deptor As Integer = 1
+End Module
