@@ -250,13 +250,13 @@ Namespace CreditorClaims
                 Dim procedureTypeIsCustom = False
                 ' The custom flag is only queried for this procedure type and stays False for
                 ' every other type.
-                If procedureTypeReport = GARTARO.Common.Enumerations.ProcedureTypes.BankruptcyCreditorRus Then
+                If procedureTypeReport = OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization Then
                     procedureTypeIsCustom = OBVEVO.Data.DBCommon.IsProcedureCustom(AMAState.ProcedureID)
                 End If
-                ' Non-custom creditor procedures and enterprise realization get the full outcome
-                ' menu. All other procedure types get the shorter one.
-                If (procedureTypeReport = GARTARO.Common.Enumerations.ProcedureTypes.BankruptcyCreditorRus And procedureTypeIsCustom = False) _
-                    OrElse procedureTypeReport = GARTARO.Common.Enumerations.ProcedureTypes.RealizationEnterprise Then
+                ' Non-custom property realization and debt restructuring (the procedure types 10 and 9, as
+                ' AccountingAllController2 has them) get the full outcome menu; all others the shorter one.
+                If (procedureTypeReport = OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization And procedureTypeIsCustom = False) _
+                    OrElse procedureTypeReport = OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring Then
                     newActions.Add(ActionCatalog.AddOutcomeFullMenuAction)
                 Else
                     newActions.Add(ActionCatalog.AddOutcomeMenuAction)

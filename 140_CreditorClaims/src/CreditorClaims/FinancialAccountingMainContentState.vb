@@ -255,10 +255,10 @@ Namespace CreditorClaims
                         acc = accs.Account.First()
                     End If
 
-                    ' The bank start balance goes onto the first deposit account. It is added only
-                    ' if that account already has a transaction up to PeriodEnd.
+                    ' The starting balances of the debtor's deposit (Makings) accounts go onto the first
+                    ' deposit account group, only if that group already has a transaction up to PeriodEnd.
                     If acc IsNot Nothing Then
-                        Dim startBalance = New Decimal(AccountGroupInfoHelper.GetBalanceSumByType(AMAState.ManProcId, GARTARO.Data.CS.ImportBankStatement.Model.AccountTypeEnum.BankBalance))
+                        Dim startBalance = New Decimal(AccountGroupInfoHelper.GetBalanceSumByType(AMAState.ManProcId, GARTARO.Data.CS.ImportBankStatement.Model.AccountTypeEnum.Makings))
 
                         If (accountsSumm.ContainsKey(acc.account_id)) Then
                             accountsSumm(acc.account_id) += startBalance
