@@ -724,17 +724,17 @@ Public Class DebtForm
         ' always sent empty.
         Dim dic As New Dictionary(Of Guid, OBVEVO.DebtData) From {{
                                                                 debtId, New OBVEVO.DebtData With {
-                                                                        .DebitorOwner = New DebtInfo2 With {.Inn = txtDebitorInn.Text,
+                                                                        .DebitorOwner = New DebtorIdentity With {.Inn = txtDebitorInn.Text,
                                                                                                             .Ogrn = txtDebitorOgrn.Text,
                                                                                                             .Snils = String.Empty,
-                                                                                                            .DebtorName = linkDebitor.txtText.Text},
+                                                                                                            .Name = linkDebitor.txtText.Text},
                                                                         .DateOfCreation = dser,
                                                                         .RestAmount = totalDec,
                                                                         .StartAmount = debtSummDec}}}
 
         ' DebtorData describes the bankrupt debtor from deptorRow. Null columns are sent as empty
         ' strings.
-        Return New DebtsRequest With {.DebtorData = New DebtInfo2 With {.Inn = inn,
+        Return New DebtsRequest With {.DebtorData = New DebtorInfo2 With {.Inn = inn,
                                                                         .Ogrn = ogrn,
                                                                         .Snils = snils,
                                                                         .DebtorName = fullname},

@@ -87,10 +87,10 @@ Namespace CreditorClaims
                                ByVal existingSpouses As IEnumerable(Of OBVEVO.Domain.Debtor.Spouse),
                                ByVal debtor As OBVEVO.Data.DeptorDS.DeptorRow)
             Dim contacts = New ContactDS()
-            ' Only spouses that match no entry in existingSpouses (by AreEqual) get a contact. For
+            ' Only spouses that match no entry in existingSpouses (by Equals) get a contact. For
             ' example, spouses [A, B] with existing [A] creates one contact, for B. Two equal new
             ' spouses in the same list would both be created.
-            For Each spouse In spouses.Where(Function(s) existingSpouses.All(Function(gs) Not gs.AreEqual(s)))
+            For Each spouse In spouses.Where(Function(s) existingSpouses.All(Function(gs) Not gs.Equals(s)))
                 Dim contactRow = contacts.Contact.NewContactRow()
                 contactRow.contact_id = Guid.NewGuid()
                 contactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
@@ -303,7 +303,7 @@ Namespace CreditorClaims
                         Next
                         AssemblyBO.Update(ad)
 
-                        Me.AMAState.MainForm.RefreshAssemblies()
+                        Me.AMAState.MainForm.RefreshContent()
                     End If
                 Else
                     Alert.Warning(Nothing, "Нельзя сменить категорию для предприятия-застройщика, так как в процедурах банкротства данного должника имеются объекты строительства или требования кредиторов в очереди участников строительства.")
@@ -325,7 +325,7 @@ Namespace CreditorClaims
                     Next
                     AssemblyBO.Update(ad)
 
-                    Me.AMAState.MainForm.RefreshAssemblies()
+                    Me.AMAState.MainForm.RefreshContent()
                 End If
             End If
         End Sub

@@ -711,9 +711,9 @@ Partial Public Class DebtorForm
         Dim list = docScanController.LoadDocuments()
 
 
-        ' A current passport copy is a passport document with no DateEnd. The link is shown either
-        ' way; only its text changes.
-        Dim passportNotUpdate As Boolean = list.DocumentsList.Where(Function(x) x.DocumentTitle = DocumentTypes.Passport AndAlso x.DateEnd Is Nothing).Any()
+        ' A passport copy is a stored document of the passport type (a new copy replaces the old
+        ' one). The link is shown either way; only its text changes.
+        Dim passportNotUpdate As Boolean = list.DocumentsList.Where(Function(x) x.Type = GARTARO.FileStore.Core.Controllers.DebtorDocScanController.TYPE_PASSPORT).Any()
 
         If (passportNotUpdate) Then
             lnkPassport.FormPassportScanLinkText = "Копия паспорта"
@@ -736,9 +736,9 @@ Partial Public Class DebtorForm
             )
 
         Dim list = docScanController.LoadDocuments()
-        ' isListEmpty is True when a passport copy with no DateEnd already exists; in that case
+        ' isListEmpty is True when a passport copy already exists; in that case
         ' the scan folder opens instead of the add form.
-        Dim isListEmpty = list.DocumentsList.Where(Function(x) x.DocumentTitle = DocumentTypes.Passport AndAlso x.DateEnd Is Nothing).Any()
+        Dim isListEmpty = list.DocumentsList.Where(Function(x) x.Type = GARTARO.FileStore.Core.Controllers.DebtorDocScanController.TYPE_PASSPORT).Any()
         If (isListEmpty) Then
             docScanController.OpenFolder(Me)
         Else
@@ -750,7 +750,7 @@ Partial Public Class DebtorForm
                     list = docScanAdd.SavedDocs
                 End If
 
-                Dim passportNotUpdate As Boolean = list.DocumentsList.Where(Function(x) x.DocumentTitle = DocumentTypes.Passport AndAlso x.DateEnd Is Nothing).Any()
+                Dim passportNotUpdate As Boolean = list.DocumentsList.Where(Function(x) x.Type = GARTARO.FileStore.Core.Controllers.DebtorDocScanController.TYPE_PASSPORT).Any()
 
                 If (passportNotUpdate) Then
                     e.FormPassportScanLinkText = "Копия паспорта"
