@@ -4,7 +4,7 @@ using System.Linq;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.InternalDS;
+using static OBVEVO.Data.InternalDS;
 using static OBVEVO.Data.ManagerProcedureDS;
 using static OBVEVO.Data.DeptorDS;
 using static OBVEVO.Data.ManagerDS;
