@@ -192,6 +192,7 @@ Public Class PartCTests
         Assert.Equal(700D, AccountBO.CalculateRestAmount(main, New Date(2024, 1, 31))) ' the opening balance is dated the day the account was made
         Dim view = AccountTransactionBO.GetAll(_manProcId, main, True).AccountingAll
         Assert.Equal(1000D, view(0).balance)
+        Assert.Equal(100D, view.Where(Function(r) r.op = "Начальное сальдо").Sum(Function(r) r.amount)) ' the accounting view's opening figure
         Assert.Equal(4, AccountTransactionBO.GetAll(_manProcId, main, False).AccountingAll.Count)
         Assert.Equal(800D, AccountTransactionBO.GetAll(_manProcId, Guid.Empty, True).AccountingAll(0).balance)
         Assert.Equal("Остаток", AccountTransactionBO.GetBalanceGridTableData(_manProcId).BalanceGridData(2).balance_name)
