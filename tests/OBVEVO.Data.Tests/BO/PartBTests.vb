@@ -173,6 +173,7 @@ Public Class PartBTests
         Assert.All(accounts, Sub(a) Assert.Equal("ПАО Банк", a.bank_fullname))
         Assert.Equal("40702810000000000002", DeptorAccountBO.GetByDeptorIdAndAccountType(_deptorId, 3).DeptorAccount.Single().account)
         Assert.True(DeptorAccountBO.HasMainDeptorAccount(_manProcId))
+        Assert.Equal("40702810000000000001", accounts.Single(Function(a) a.object_type = DBCommon.AccountOwnerObjectType_Deptor AndAlso a.account_is_main AndAlso a.main_account).account)
         ' A statement can be booked only to an account whose kind has an accounting group in the procedure.
         Assert.Empty(DeptorAccountBO.GetNotClosedWithAppointByAccountGroupAndManprocId(_manProcId).DeptorAccount)
         Execute(String.Format("INSERT INTO Account (account_id, manproc_id, account_group, account_name) VALUES ('{0}', '{1}', 1, 'Основной')", Guid.NewGuid(), _manProcId))
