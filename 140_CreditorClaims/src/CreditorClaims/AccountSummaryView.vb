@@ -666,6 +666,11 @@ Partial Public Class AccountSummaryView
         End If
     End Sub
 
+    ''' <summary>A click on a balance header opens the accounts filter, as the filter link does.</summary>
+    Private Sub BalanceViewGrid_AllAccountsFilterChanged(ByVal sender As Object, e As EventArgs)
+        Controller.DoCommand("OpenFormAccountSummaryFiltersDialog")
+    End Sub
+
     Private Sub lnkAccountSummaryFilters_LinkClicked(ByVal sender As Object, e As EventArgs)
         Controller.DoCommand("OpenFormAccountSummaryFiltersDialog")
     End Sub
@@ -722,7 +727,7 @@ Partial Public Class AccountSummaryView
     Private Sub pnlChangeBalanceDate_CurrentDateChanged(sender As Object, e As EventArgs)
         Dim statisticsController = CType(AMABaseController.Instance, MainController)
         If _prevViewDossierId <> Guid.Empty Then
-            statisticsController.SendDatamartStatistic(_inn, _ogrn, _snils, Interop.Datamart.DMStatisticSections.AccountingSummary)
+            statisticsController.SendDatamartStatistic(_inn, _ogrn, _snils, Interop.Datamart.DMStatisticSections.AccountTransactionChangeBalanceDate)
         End If
         CurrentDateChanged(pnlChangeBalanceDate.CurrentDate)
     End Sub
