@@ -617,7 +617,7 @@ Public Class PropertiesForm
             Common.Settings.Instance.ReportPreviewFont = f.FontInfo
             Me.SetLinkAboutFont()
             ' Custom and other font types are reported under different statistic sections.
-            If Common.Settings.Instance.ReportPreviewFont.FontType = Domain.ManagerReportPreview.CustomeFontType.Custom Then
+            If Common.Settings.Instance.ReportPreviewFont.FontType = Domain.ManagerReportPreview.CustomeFontType.Arial Then
                 App.Analytics.CardIndex.DataMartStatisticSender.SendStatisticBySection(CStr(472))
             Else
                 App.Analytics.CardIndex.DataMartStatisticSender.SendStatisticBySection(CStr(471))

@@ -556,7 +556,7 @@ Partial Public Class FormProperties
             Settings.Instance.ReportPreviewFont = form.FontInfo
 
             Me.InitializeRtk()
-            If Settings.Instance.ReportPreviewFont.FontType = OBVEVO.Domain.ManagerReportPreview.CustomeFontType.NetworkFontFail Then
+            If Settings.Instance.ReportPreviewFont.FontType = OBVEVO.Domain.ManagerReportPreview.CustomeFontType.Arial Then
                 Global.Addresses.DataMartStatistic.SendStatisticByName(CStr(472))
                 Exit Sub
             End If

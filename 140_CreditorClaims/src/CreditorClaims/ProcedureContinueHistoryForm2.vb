@@ -102,7 +102,7 @@ Public Class ProcedureContinueHistoryForm2
     ''' changes only through SetContent.
     ''' </summary>
     Public Function AddProcedureContinueDate() As String Implements IManagerProcedureContinueHistory.AddProcedureContinueDate
-        Using view As New FormProcedureContinueDate(New ProcedureContinueInfo)
+        Using view As New ProcedureContinueDialog(New ProcedureContinueInfo)
             If view.ShowDialog(Me) = DialogResult.OK Then
                 Return JsonConvert.SerializeObject(view.CurrentProcedureContinueInfo)
             Else
@@ -115,7 +115,7 @@ Public Class ProcedureContinueHistoryForm2
         Implements IManagerProcedureContinueHistory.EditProcedureContinueDate
         Dim m_procedureContinueInfo As ProcedureContinueInfo =
                 JsonConvert.DeserializeObject(Of ProcedureContinueInfo)(request)
-        Using view As New FormProcedureContinueDate(m_procedureContinueInfo)
+        Using view As New ProcedureContinueDialog(m_procedureContinueInfo)
             If view.ShowDialog(Me) = DialogResult.OK Then
                 Return JsonConvert.SerializeObject(view.CurrentProcedureContinueInfo)
             Else

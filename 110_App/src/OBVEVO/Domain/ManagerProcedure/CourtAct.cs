@@ -6,6 +6,8 @@ namespace OBVEVO.Domain.ManagerProcedure
 		/// Definition is 0 and the default. Resolution is 1.
 		/// </summary>
 		Definition,
-		Resolution
+		Resolution,
+		// r3c:
+		Honor = 2
 	}
 }
