@@ -417,7 +417,7 @@ Partial Public Class ManagerProcedureForm
     End Sub
 
     ''' <summary>
-    ''' DoCommandEx gets this form's Handle and may open dialogs, so it is marshalled to the UI
+    ''' BackgroundRequestState.DoWork may open dialogs, so it is marshalled to the UI
     ''' thread with Invoke; the worker thread only waits for it to finish. If it throws, the page
     ''' still gets a response whose Data is "error".
     ''' </summary>
@@ -428,7 +428,9 @@ Partial Public Class ManagerProcedureForm
 
         Try
             Invoke(Sub()
-                       response.Data = g_amaBase.DoCommandEx(original.FormName, original.FormOperation, original.Params, Me.Handle).Data
+                       Dim request As New BackgroundRequestState With {.FormArgs = original, .ResultArgs = response, .WorkArgs = e, .Owner = Me}
+                       request.DoWork()
+                       response = request.ResultArgs
                        lastRequestResult = $"Результат запроса: {JsonConvert.SerializeObject(response)}."
                    End Sub)
         Catch ex As Exception

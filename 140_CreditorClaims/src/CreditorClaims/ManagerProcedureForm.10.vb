@@ -237,7 +237,12 @@ Partial Public Class ManagerProcedureForm
                                                  String.Empty)
         Dim oresult As String = String.Empty
         Try
-            Invoke(New CreditorClaims.ManagerSearchBridge.VoidCallback(Sub() oresult = OpenModalProcedureForm(bwFormArgs.FormName, bwFormArgs.FormOperation)))
+            Invoke(New CreditorClaims.ManagerSearchBridge.VoidCallback(
+                   Sub()
+                       Dim request As New BackgroundWorkArgs With {.FormArgs = bwFormArgs, .ResultArgs = bwFormResult, .WorkArgs = e, .Owner = Me}
+                       request.OnDoWork()
+                       oresult = request.ResultArgs.Data
+                   End Sub))
         Catch ex As Exception
             bwFormResult.Data = "error"
             e.Result = bwFormResult

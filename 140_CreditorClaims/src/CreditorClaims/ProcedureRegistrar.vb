@@ -404,7 +404,7 @@ Public Class ProcedureRegistrar
     ''' transfer returns False.
     ''' </summary>
     Private Function ExchangeDataAndGetResult(ByRef cpi As CourtProcedureInfo, config As DataExchangeSettingsExtended) As Boolean
-        Dim transferSettings As New OBVEVO.CaseBook.DataTransferSettings()
+        Dim transferSettings As New OBVEVO.DataExchange.DataTransferSettings()
 
         transferSettings.GetCourtDates = config.GetCourtDates
         transferSettings.DownloadEfrsbMessage = config.DownloadEfrsbMessage
@@ -431,7 +431,7 @@ Public Class ProcedureRegistrar
         ' An empty token is sent when no license is loaded.
         transferSettings.Token = If(LicenseManager2.CurrentLicense IsNot Nothing, LicenseManager2.CurrentLicense.license_id, "")
 
-        Dim model = New OBVEVO.CaseBook.DataTransferProcedureInfoShort()
+        Dim model = New OBVEVO.DataExchange.DataTransferProcedureInfoShort()
         ' The first check needs both the user's acceptance and at least one of court dates, claims
         ' or court documents requested.
         model.AllowCTB = config.GalteNorAccept AndAlso (config.GetCourtDates OrElse config.ShouldSaveClaims OrElse config.SaveCourtDocs)
@@ -439,15 +439,15 @@ Public Class ProcedureRegistrar
         model.AllowSendRegistryToDatamart = config.DatamartAccept
         model.ManProcID = cpi.ManProcId
 
-        Dim itemsToTransfer As New List(Of OBVEVO.CaseBook.DataTransferProcedureInfoShort)
+        Dim itemsToTransfer As New List(Of OBVEVO.DataExchange.DataTransferProcedureInfoShort)
         itemsToTransfer.Add(model)
         transferSettings.Procedures = itemsToTransfer
 
-        Dim transferForm As New OBVEVO.CaseBook.DataTransferForm.DataTransferForm(transferSettings)
+        Dim transferForm As New OBVEVO.DataExchange.DataTransferForm.DataTransferForm(transferSettings)
 
         transferForm.ShowDialog(AMAState.MainForm)
 
-        Return transferForm.Result = OBVEVO.CaseBook.DataTransferResult.Success
+        Return transferForm.Result = OBVEVO.DataExchange.DataTransferResult.OK
 
     End Function
 
