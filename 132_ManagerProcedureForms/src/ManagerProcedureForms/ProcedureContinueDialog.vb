@@ -57,7 +57,7 @@ Namespace ManagerProcedureForms
             box.Mask = "00/00/0000"
             box.Location = New Point(310, top)
             box.Size = New Size(100, 20)
-            If value.HasValue Then box.Text = Util.GetDate(value.Value, Util.DateFormat.Short)
+            If value.HasValue Then box.Text = OBVEVO.Common.Util.GetDate(value.Value, OBVEVO.Common.Util.DateFormat.Short)
             Controls.Add(box)
         End Sub
 
@@ -77,7 +77,7 @@ Namespace ManagerProcedureForms
 
         Private Shared Function ReadDate(box As MaskedTextBox) As Date?
             If Not ValidationContext.DateIsValid(box) Then Return Nothing
-            Return Util.ParseDate(box.Text, Util.DateFormat.Short)
+            Return OBVEVO.Common.Util.ParseDate(box.Text, OBVEVO.Common.Util.DateFormat.Short)
         End Function
 
     End Class
