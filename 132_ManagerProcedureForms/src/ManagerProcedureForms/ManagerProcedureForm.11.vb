@@ -207,14 +207,14 @@ Namespace ManagerProcedureForms
 						' The list is read back from the database whether or not the dialog was
 						' confirmed.
 						Dim controller As New CS.Managers.Insurance.Controller.ManagerInsuranceController(BO.ManagerBO.GetById(Owner._managerId))
-						DataJson = JsonConvert.SerializeObject(New DebtorWorkerImport.InsuranceHolder(Of IList(Of CS.Managers.Insurance.Models.ManagerInsurance))(controller.GetInsuranceList()))
+						DataJson = JsonConvert.SerializeObject(New App.Interop.ResultHolder(Of IList(Of CS.Managers.Insurance.Models.ManagerInsurance))(controller.GetInsuranceList()))
 						Exit Select
 
 					Case "AddNewInsurance"
 						Dim controller As New CS.Managers.Insurance.Controller.ManagerInsuranceController(BO.ManagerBO.GetById(Owner._managerId))
 						controller.AddNewInsurance()
 						' Returns only the newest insurance, not the whole list.
-						DataJson = JsonConvert.SerializeObject(New DebtorWorkerImport.InsuranceHolder(Of CS.Managers.Insurance.Models.ManagerInsurance)(controller.GetLastInsurance()))
+						DataJson = JsonConvert.SerializeObject(New App.Interop.ResultHolder(Of CS.Managers.Insurance.Models.ManagerInsurance)(controller.GetLastInsurance()))
 						Exit Select
 
 					Case "OpenProcedureContinueHistoryForm"

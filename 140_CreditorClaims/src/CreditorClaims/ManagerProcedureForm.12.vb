@@ -212,14 +212,14 @@ Partial Class ManagerProcedureForm
                     ' The manager is reread after the update. The list is returned whether or not
                     ' the dialog was confirmed.
                     Dim insuranceController = New ManagerInsuranceController(BO.ManagerBO.GetById(Owner._managerId))
-                    Dim insuranceModel = New Global.Accounts.InsuranceHolder(Of IList(Of ManagerInsurance))(insuranceController.GetInsuranceList())
+                    Dim insuranceModel = New Global.App.Interop.ResultHolder(Of IList(Of ManagerInsurance))(insuranceController.GetInsuranceList())
                     ProcedureKey = JsonConvert.SerializeObject(insuranceModel)
                 Case "AddNewInsurance"
                     Dim insuranceController = New ManagerInsuranceController(BO.ManagerBO.GetById(Owner._managerId))
                     insuranceController.AddNewInsurance()
                     ' Returns only the insurance that GetLastInsurance reports after the add,
                     ' wrapped in an InsuranceHolder.
-                    Dim lastInsuranceModel = New Global.Accounts.InsuranceHolder(Of ManagerInsurance)(insuranceController.GetLastInsurance())
+                    Dim lastInsuranceModel = New Global.App.Interop.ResultHolder(Of ManagerInsurance)(insuranceController.GetLastInsurance())
                     ProcedureKey = JsonConvert.SerializeObject(lastInsuranceModel)
                 Case "OpenProcedureContinueHistoryForm"
                     ' The page's current tab content is copied into the owner before the dialog
