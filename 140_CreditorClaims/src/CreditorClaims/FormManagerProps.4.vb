@@ -501,7 +501,7 @@ Namespace CreditorClaims
 				If OpenFotoDialog.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
 					Dim Foto As Image = Image.FromFile(OpenFotoDialog.FileName)
 					Dim resizerAdapter As New ImageResizer(33, 33)
-					pbManagerPhoto.Image = resizerAdapter.Resize(Foto)
+					pbManagerPhoto.Image = resizerAdapter.ResizeImage(Foto)
 					Me.HasPhoto = True
 					Return True
 				Else
