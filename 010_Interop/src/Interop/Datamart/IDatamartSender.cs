@@ -749,6 +749,9 @@ namespace Interop.Datamart
         РазделМайПроцедура_Отчеты_Утвердить_Один = 4401,
         РазделМайПроцедура_Отчеты_ОтправкаКредиторам = 4402,
         РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один = 4403,
-        РазделМайПроцедура_Отчеты_передан_АУ = 4404
+        РазделМайПроцедура_Отчеты_передан_АУ = 4404,
+        // r3c: the newspaper publication (032 RegisterKommersantController) and the register's new entry (032 FormRegisterInfo)
+        MANUAL_OPERATION_PLACE_AD_IN_KOMMERSANT = 9551,
+        Section320_Registration_Reg = 9552
     }
 }
