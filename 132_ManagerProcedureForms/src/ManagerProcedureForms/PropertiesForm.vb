@@ -616,7 +616,7 @@ Public Class PropertiesForm
             End If
             Common.Settings.Instance.ReportPreviewFont = f.FontInfo
             Me.SetLinkAboutFont()
-            ' Custom and other font types are reported under different statistic sections.
+            ' Arial, the font other than the default Times New Roman, is reported under its own statistic section.
             If Common.Settings.Instance.ReportPreviewFont.FontType = Domain.ManagerReportPreview.CustomeFontType.Arial Then
                 App.Analytics.CardIndex.DataMartStatisticSender.SendStatisticBySection(CStr(472))
             Else
