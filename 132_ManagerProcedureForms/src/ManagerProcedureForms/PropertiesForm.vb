@@ -616,8 +616,8 @@ Public Class PropertiesForm
             End If
             Common.Settings.Instance.ReportPreviewFont = f.FontInfo
             Me.SetLinkAboutFont()
-            ' Custom and other font types are reported under different statistic sections.
-            If Common.Settings.Instance.ReportPreviewFont.FontType = Domain.ManagerReportPreview.CustomeFontType.Custom Then
+            ' Arial, the font other than the default Times New Roman, is reported under its own statistic section.
+            If Common.Settings.Instance.ReportPreviewFont.FontType = Domain.ManagerReportPreview.CustomeFontType.Arial Then
                 App.Analytics.CardIndex.DataMartStatisticSender.SendStatisticBySection(CStr(472))
             Else
                 App.Analytics.CardIndex.DataMartStatisticSender.SendStatisticBySection(CStr(471))

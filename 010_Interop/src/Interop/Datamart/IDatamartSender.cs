@@ -757,6 +757,9 @@ namespace Interop.Datamart
         Debtor_DebtFromNotIncludeInCommercialOffersCheckbox = 8804,
         Debtor_BiddingPrepares_ProceduralStart = 8805,
         Debtor_BiddingPrepares_StageProcessing = 8806,
-        ClickOpenHelpDebtorPrepareBidding = 8807
+        ClickOpenHelpDebtorPrepareBidding = 8807,
+        // r3c: the newspaper publication (032 RegisterKommersantController) and the register's new entry (032 FormRegisterInfo)
+        MANUAL_OPERATION_PLACE_AD_IN_KOMMERSANT = 9551,
+        Section320_Registration_Reg = 9552
     }
 }
