@@ -719,10 +719,10 @@ Public Class FinancialReportGenerator
 
     Private Function isFinalResultsSet(results As Результаты, model As InfoAboutFADebtorPhysicalModel) As Boolean
         Dim er As Boolean = True
-        If results.восстановить = Восстановить.Возможно_определить AndAlso Not String.IsNullOrEmpty(model.InfoAboutRestoringDebtor.TypeText) Then
+        If results.восстановить = Восстановить.Неопределено AndAlso Not String.IsNullOrEmpty(model.InfoAboutRestoringDebtor.TypeText) Then
             er = False
         Else
-            If results.восстановить = Восстановить.Невозможно_определить AndAlso Not model.InfoAboutRestoringDebtor.TypeText.ToLower.Contains("невозможно") Then
+            If results.восстановить = Восстановить.Невозможно AndAlso Not model.InfoAboutRestoringDebtor.TypeText.ToLower.Contains("невозможно") Then
                 er = False
             Else
                 If results.восстановить = Восстановить.Возможно AndAlso Not model.InfoAboutRestoringDebtor.TypeText.ToLower.Contains("возможно") Then
@@ -733,7 +733,7 @@ Public Class FinancialReportGenerator
 
         If Not er Then Return er
 
-        If results.средств = Средств.Невозможно_определить AndAlso Not String.IsNullOrEmpty(model.InfoSufficiencyCoverPayingRemunerationAU.TypeText) Then
+        If results.средств = Средств.Неопределено AndAlso Not String.IsNullOrEmpty(model.InfoSufficiencyCoverPayingRemunerationAU.TypeText) Then
             er = False
         Else
             If results.средств = Средств.Недостаточно AndAlso Not model.InfoSufficiencyCoverPayingRemunerationAU.TypeText.ToLower.Contains("недостаточно") Then

@@ -792,7 +792,7 @@ Namespace ManagerProcedureForms
                                 End If
 
                             Case "OpenDebtorWorkersProps"
-                                Dim mdb = New DebtorWorkers.FormWorkerList(managerProcedureData.deptor_id, managerProcedureData.manproc_id)
+                                Dim mdb = New Dismissal.WorkerListForm(managerProcedureData.deptor_id, managerProcedureData.manproc_id)
 
                                 If mdb.ShowDialog() = DialogResult.OK Then
                                     senderStr = JsonConvert.SerializeObject(ManagerReportData.WorkerDataCollect(managerProcedureData, _reportDate))
@@ -1802,8 +1802,8 @@ Namespace ManagerProcedureForms
             _reportPath = reportPath
             _saveToDefault = saveToDefault
             Try
-                Dim exporter = New ReportDocumentExporter()
-                exporter.ExportReport(_manProcId, Now, _reportPath, _saveToDefault, reportId, False, "")
+                Dim exporter = New ManagerDocumentGenerator()
+                exporter.GenerateDocument(_manProcId, Now, _reportPath, _saveToDefault, reportId, False, "")
                 DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(33, DMStatisticSections), Nothing)
             Catch ex As Exception
                 ' The error is shown to the user and then rethrown, so the command faults and the

@@ -192,7 +192,7 @@ Public Class ManagerReportPreviewForm2
         Dim head_id = HeaderDataProvider.GetFirstDocumentId(baseManProc.manager_id)
         Dim documentId = HeaderDataProvider.GetHeaderDocumentId(head_id)
         Dim existUserData = HeaderDataProvider.BuildManagerReport(baseManProc, baseDebtor, baseManager, baseMainProcedure)
-        Return JsonConvert.SerializeObject(HeaderDataProvider.MakeManagerDataModel(HeaderBO.GetTableByDocumentId(head_id, existUserData, baseManProc), documentId))
+        Return JsonConvert.SerializeObject(HeaderDataProvider.FillHeaderInfoFromManagerData(HeaderBO.GetTableByDocumentId(head_id, existUserData, baseManProc), documentId))
     End Function
 
     Public Function OpenReportSettings() As String Implements IManagerReportPreviewExternal.OpenReportSettings
@@ -640,7 +640,7 @@ Public Class ManagerReportPreviewForm2
                                End If
 
                            Case "OpenDebtorWorkersProps"
-                               Dim workersForm As New Global.B.DebtorWorkersForm(baseManProc.deptor_id, baseManProc.manproc_id)
+                               Dim workersForm As New Dismissal.WorkerListForm(baseManProc.deptor_id, baseManProc.manproc_id)
                                If workersForm.ShowDialog() = DialogResult.OK Then
                                    data = JsonConvert.SerializeObject(ManagerReportData.WorkerDataCollect(baseManProc))
                                End If
@@ -759,8 +759,8 @@ Public Class ManagerReportPreviewForm2
                                Dim parentId As Guid = ManagerProcedureBO.DefineParentId(baseManProc.procedure_id)
                                Dim savedInfo As InfoAboutTheAnalysisOfTheFinancialStatusOfDebtorModel = InfoAboutTheFAConditionController.OpenFormWithSavingInDB(baseManProc.manproc_id, parentId, currentInfo, Me)
                                If savedInfo IsNot Nothing Then
-                                   Dim reportInfoFA As СведенияОФинансовомАнализе = ManagerReportData.ConvertToReportAUInfoFA(savedInfo)
-                                   data = JsonConvert.SerializeObject(New ОбновлениеСведенийФА() With {.ФА = reportInfoFA, .СуммыУказаныВ = ManagerReportData.GetCostUnits(proctureCharacteristics)})
+                                   Dim reportInfoFA As Global.GARTARO.Data.CS.ManagerProcedure.Report.Models.СведенияОФинансовомАнализе = Global.GARTARO.Data.CS.ManagerProcedure.Report.ManagerReportData.ConvertToReportAUInfoFA(savedInfo)
+                                   data = JsonConvert.SerializeObject(New Global.GARTARO.Data.CS.ManagerProcedure.Report.Models.ОбновлениеСведенийФА() With {.ФА = reportInfoFA, .СуммыУказаныВ = ManagerReportData.GetCostUnits(proctureCharacteristics)})
                                End If
                        End Select
 
@@ -1314,8 +1314,8 @@ Public Class ManagerReportPreviewForm2
     ''' </summary>
     Private Sub GenerateReportWithManagerSign(args As BwFormArgs)
         Try
-            Dim reportGenerator = New ReportDocumentExporter()
-            reportGenerator.CreateReportDoc(main_doc_id, Now, _filenameHtmlSrc, _withManagerSign,
+            Dim reportGenerator = New ManagerDocumentGenerator()
+            reportGenerator.GenerateDocument(main_doc_id, Now, _filenameHtmlSrc, _withManagerSign,
                                             args.Data, False, "")
 
             Dim controller = DirectCast(AMABaseController.Instance, MainController)

@@ -2,6 +2,7 @@ Imports OBVEVO.Common
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Reports
+Imports OBVEVO.Domain.ManagerReportPreview
 
 Namespace Assembly.Views
     ''' <summary>
@@ -87,6 +88,33 @@ Namespace Assembly.Views
         Public Shared Function IsSpecialHeaderDocument(headerId As Guid) As Boolean
             ' True when the header's first document is the arbitration court order.
             Return (GetFirstDocumentId(headerId) = DBCommon.GetGuid(DBCommon.HeaderDocumentId.Cases))
+        End Function
+
+        ''' <summary>
+        ''' The header block for the report page: its kind (the six header documents in their order,
+        ''' Header1 to Header6; an unknown document leaves the kind unset) and, per row of the
+        ''' header table, the text of its cells, one paragraph a line.
+        ''' </summary>
+        Public Shared Function FillHeaderInfoFromManagerData(headerTable As String, documentId As DBCommon.HeaderDocumentId) As PreviewHeaderInfo
+            Dim info As New PreviewHeaderInfo With {.HeaderData = New List(Of List(Of String))}
+            If documentId <> DBCommon.HeaderDocumentId.Unknown Then
+                info.HeaderType = CType(documentId - DBCommon.HeaderDocumentId.Bankruptcy + 1, HeaderDocumentType)
+            End If
+            If String.IsNullOrEmpty(headerTable) Then Return info
+
+            Dim html As New HtmlAgilityPack.HtmlDocument()
+            html.LoadHtml(headerTable)
+            Dim rows = html.DocumentNode.SelectNodes("//tr")
+            If rows Is Nothing Then Return info
+            For Each row In rows
+                Dim cells As New List(Of String)
+                For Each cell In row.Elements("td")
+                    Dim paragraphs = cell.Elements("p").Select(Function(p) HtmlAgilityPack.HtmlEntity.DeEntitize(p.InnerText)).ToList()
+                    cells.Add(If(paragraphs.Count > 0, String.Join(Environment.NewLine, paragraphs), HtmlAgilityPack.HtmlEntity.DeEntitize(cell.InnerText)))
+                Next
+                info.HeaderData.Add(cells)
+            Next
+            Return info
         End Function
 
         ''' <summary>
