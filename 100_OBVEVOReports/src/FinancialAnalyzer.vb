@@ -135,7 +135,7 @@ Public Class FinancialAnalyzer
 
         Dim RegTotArgs As New Data.RegistryTotalsArgs(ManProcID, Nothing)
         Dim RegTotCalc As New Data.RegistryTotalsCalculator(RegTotArgs)
-        Dim providers As List(Of NameDeclension.Core.IContactNameDeclinedProvider) = NameDeclension.Core.DataAccess.ADO.ContactNameDeclinedProvider.GetListByManagerProcedure(Data.DB.g_Connection, ManProcID)
+        Dim providers As List(Of Global.Reports.Outcome) = Global.Reports.Outcome.GetListByManagerProcedure(Data.DB.g_Connection, ManProcID)
 
         TotalDebt += GetLineValue(RegTotArgs, 1, 0, _EndRegistryDate, providers)
         TotalDebt += GetLineValue(RegTotArgs, 2, 0, _EndRegistryDate, providers)
@@ -184,15 +184,15 @@ Public Class FinancialAnalyzer
     End Function
 
     Private Shared Function GetLineValue(ByVal args As Data.RegistryTotalsArgs, ByVal RegistryClaimPart As Byte, ByVal ClaimType As Byte, _
-                                         ByVal ActualDate As Date, ByVal providers As IEnumerable(Of NameDeclension.Core.IContactNameDeclinedProvider)) As Decimal
+                                         ByVal ActualDate As Date, ByVal providers As IEnumerable(Of Global.Reports.Outcome)) As Decimal
         ' Only root claims count, and the reducing sum is subtracted from their total.
         Dim requirments As IEnumerable(Of Data.CreditorRegistryDS.CreditorClaimRow) = _
             Data.RegistryFacade.GetRootClaims( _
-                Global.Claims.GetClaimsBy( _
+                Global.Reports.RegistryReport.GetCreditorClaimList( _
                     args, RegistryClaimPart, Data.BO.CreditorClaimBO.ConvertClaimPart(RegistryClaimPart, ClaimType), ActualDate, False _
                 ))
-        Dim totalSum As Decimal = Global.Claims.GetClaimsTotalSum(requirments)
-        Dim reductionSum As Double = Global.Claims.GetReducingSum(args, RegistryClaimPart, ClaimType, ActualDate, requirments, providers)
+        Dim totalSum As Decimal = Global.Reports.RegistryReport.TotalClaimSum(requirments)
+        Dim reductionSum As Double = Global.Reports.RegistryReport.TotalSumPaid(args, RegistryClaimPart, ClaimType, ActualDate, requirments, providers)
         Return CDec(totalSum - reductionSum)
     End Function
 
@@ -200,7 +200,7 @@ Public Class FinancialAnalyzer
                                    ByVal type As Byte, ByVal claimPartId As Byte, _
                                    ByVal claimType As Byte, ByVal total As Double, _
                                    ByVal TotalWithPenalties As Double, ByVal RowText As String, _
-                                   ByVal providers As IEnumerable(Of NameDeclension.Core.IContactNameDeclinedProvider), _
+                                   ByVal providers As IEnumerable(Of Global.Reports.Outcome), _
                                    Optional ByVal addPenalties As Boolean = False)
         Dim ds As New Data.CreditorRegistryDS
         Data.BO.CreditorClaimBO.GetListByDate(ManProcID, type, _EndRegistryDate, claimPartId, claimType, ds)
@@ -240,7 +240,7 @@ Public Class FinancialAnalyzer
                 End If
 
                 ' The row amount is the claim sum less what was paid up to the registry date.
-                Dim debitorDirty As Double = pritem.claim_sum - Global.Claims.GetSentSumPrev(pritem.claim_id, _EndRegistryDate, providers)
+                Dim debitorDirty As Double = pritem.claim_sum - Global.Reports.RegistryReport.GetClaimSumPaid(pritem.claim_id, _EndRegistryDate, providers)
 
                 If addPenalties Then
                     Global.CreditorComposition.addTF35Row(sb, temp, debitorDirty, 0, TotalWithPenalties, True)

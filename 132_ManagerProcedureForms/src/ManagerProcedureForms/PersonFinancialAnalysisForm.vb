@@ -86,10 +86,10 @@ Public Class PersonFinancialAnalysisForm
                 ' A dependent without a passport or birth date gets an empty string, never a
                 ' default date.
                 Dim birthday As String = If(birthDate.HasValue, birthDate.Value.ToString("dd.MM.yyyy"), "")
-                criditorsList.Add(New Global.App.Analytics.CardIndex.NameBirthDateRecord(Of String, String)(name, birthday))
-                If item.LivingWageType = LivingWageTypes.NotSet Then
+                criditorsList.Add(New With {.fio = name, .birthDate = birthday})
+                If item.LivingWageType = LivingWageTypes.Full Then
                     childsWithOutBenefit = childsWithOutBenefit + 1
-                ElseIf (item.LivingWageType = LivingWageTypes.Set) Then
+                ElseIf (item.LivingWageType = LivingWageTypes.Half) Then
                     childsWithBenefit = childsWithBenefit + 1
                 End If
             Next
@@ -165,9 +165,9 @@ Public Class PersonFinancialAnalysisForm
             End If
         End If
 
-        ' Argument order decides which value lands in which field of the record: name, category,
-        ' wage, dependents, child wage, deposit.
-        Dim objFinanalizPerson As Object = New Global.Assembly.Views.DebtorFinancialRecord(Of String, String, String, Object(), String, String)(debtor, workerCategory.ToString(), livingWage, criditorsList.ToArray(), livingWageForChild, Deposite)
+        ' The property names are the keys the page reads: name, category, wage, dependents,
+        ' child wage, deposit.
+        Dim objFinanalizPerson As Object = New With {.fio = debtor, .workerCategory = workerCategory.ToString(), .livingWageAngagedVal = livingWage, .fioAndBirthDateFromSC = criditorsList.ToArray(), .livingWageChildVal = livingWageForChild, .aboutDeposit = Deposite}
 
         result = serializer.Serialize(objFinanalizPerson)
         Return result

@@ -30,7 +30,7 @@ Public Class PrepareBridge
                 ' The second argument is the short procedure name (such as "РД" or "РИ"), despite
                 ' the parameter's name, and every Select Case in the debtor mapping branches on
                 ' it.
-                Dim data As New DebtorWorkerImport.DebtorRecord(Of Debtor)(GetDataFromInfo(propsForm.DebtorRow, procedureTypeLocal))
+                Dim data = New With {.debtor = GetDataFromInfo(propsForm.DebtorRow, procedureTypeLocal)}
                 Return JsonConvert.SerializeObject(data)
             End If
         Catch ex As Exception
@@ -44,7 +44,7 @@ Public Class PrepareBridge
             If (propsForm.ShowDialog() = DialogResult.OK) Then
                 Dim procId As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0).procedure_id, Nothing)
                 Dim procedureTypeLocal As String = DBCommon.GetShortCurrentProcedureName(procId)
-                Dim data As New DebtorWorkerImport.DebtorRecord(Of Debtor)(GetDataFromInfo(propsForm.DebtorRow, procedureTypeLocal))
+                Dim data = New With {.debtor = GetDataFromInfo(propsForm.DebtorRow, procedureTypeLocal)}
                 Return JsonConvert.SerializeObject(data)
             End If
         Catch ex As Exception
@@ -173,7 +173,7 @@ Public Class PrepareBridge
                 Dim procedureTypeLocal As String = DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(manPropsRow.procedure_id, Nothing))
                 Dim managerInfo As Manager = GetDataFromInfo(ManagerPropsForm.ManagerPropsRow, manPropsRow, procedureTypeLocal)
                 Dim managerSroInfo As ManagerSRO = GetDataFromInfo(ManagerPropsForm.ManagerPropsRow, procedureTypeLocal)
-                Dim data As New Accounting.ManagerAssignment(Of Manager, ManagerSRO)(managerInfo, managerSroInfo)
+                Dim data = New With {.manager = managerInfo, .managerSRO = managerSroInfo}
                 Return JsonConvert.SerializeObject(data)
             End If
         Catch ex As Exception
@@ -197,7 +197,7 @@ Public Class PrepareBridge
                 Dim procedureTypeLocal As String = DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(manPropsRow.procedure_id, Nothing))
                 Dim managerInfo As Manager = GetDataFromInfo(ManagerPropsForm.ManagerPropsRow, manPropsRow, procedureTypeLocal)
                 Dim managerSroInfo As ManagerSRO = GetDataFromInfo(ManagerPropsForm.ManagerPropsRow, procedureTypeLocal)
-                Dim data As New Accounting.ManagerAssignment(Of Manager, ManagerSRO)(managerInfo, managerSroInfo)
+                Dim data = New With {.manager = managerInfo, .managerSRO = managerSroInfo}
                 Return JsonConvert.SerializeObject(data)
             End If
         Catch ex As Exception
@@ -344,7 +344,7 @@ Public Class PrepareBridge
                 Dim cp As New ContactEditForm(procRow.contact_id, ManagerProcedureListDataTable)
                 If (cp.ShowDialog() = DialogResult.OK) Then
                     ' The court data is read again by contact_id, not taken from the dialog.
-                    Dim data As New DebtorWorkerImport.CourtRecord(Of Court)(GetCourt(procRow))
+                    Dim data = New With {.court = GetCourt(procRow)}
                     Return JsonConvert.SerializeObject(data)
                 End If
             End If

@@ -41,7 +41,7 @@ Public Class RegistryBuildingReports
 
     Public Shared Sub ExportRegistryBuilding(ByVal procedureId As Guid, ByVal ownerId As Guid, ByVal parentId As Guid, ByVal folderId As Guid, Optional owner As IWin32Window = Nothing)
 
-        Dim dialog As New w10(procedureId)
+        Dim dialog As New RegistryBuildingsParamsDialog(procedureId)
 
         ' Cancelling the options dialog exports nothing.
         If dialog.ShowDialog(owner) <> DialogResult.OK Then

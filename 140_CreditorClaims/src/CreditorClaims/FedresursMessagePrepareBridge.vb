@@ -34,7 +34,7 @@ Namespace CreditorClaims
                     ' ManagerProcedure(0) throws when the id has no procedure row. The catch below
                     ' logs this and the caller gets an empty string.
                     Dim id As String = DBCommon.GetShortCurrentProcedureName(GetProcedureType(ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0).procedure_id, Nothing))
-                    Dim debtorJson As String = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.Collections.DebtorRef(Of Debtor)(ConvertDebtorInfoTexttoDebtor(frmDebtorProps.DebtorRow, id)))
+                    Dim debtorJson As String = Newtonsoft.Json.JsonConvert.SerializeObject(New With {.debtor = ConvertDebtorInfoTexttoDebtor(frmDebtorProps.DebtorRow, id)})
                     Return debtorJson
                 End If
             Catch ex As Exception
@@ -50,7 +50,7 @@ Namespace CreditorClaims
                 Dim frmDebtorProps As DebtorForm = New DebtorForm(manProcId, cal_group_title)
                 If (frmDebtorProps.ShowDialog() = Windows.Forms.DialogResult.OK) Then
                     Dim id As String = DBCommon.GetShortCurrentProcedureName(GetProcedureType(ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0).procedure_id, Nothing))
-                    Dim debtorJson As String = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.Collections.DebtorRef(Of Debtor)(ConvertDebtorInfoTexttoDebtor(frmDebtorProps.DebtorRow, id)))
+                    Dim debtorJson As String = Newtonsoft.Json.JsonConvert.SerializeObject(New With {.debtor = ConvertDebtorInfoTexttoDebtor(frmDebtorProps.DebtorRow, id)})
                     Return debtorJson
                 End If
             Catch ex As Exception
@@ -232,7 +232,7 @@ Namespace CreditorClaims
                     Dim manSRO = ConvertManagerTextToManagerSRO(frmManagerProps.ManagerPropsRow, id)
                     ' Manager and SRO data are serialized together as one pair, so the caller
                     ' receives both in a single JSON document.
-                    Dim jdoc As String = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.App.Hashing.ManagerPair(Of Manager, ManagerSRO)(managerModel, manSRO))
+                    Dim jdoc As String = Newtonsoft.Json.JsonConvert.SerializeObject(New With {.manager = managerModel, .managerSRO = manSRO})
                     Return jdoc
                 End If
             Catch ex As Exception
@@ -255,7 +255,7 @@ Namespace CreditorClaims
                     Dim id As String = DBCommon.GetShortCurrentProcedureName(GetProcedureType(manProc.procedure_id, Nothing))
                     Dim managerModel = ConvertManagerInfoTexttoManager(frmManagerProps.ManagerPropsRow, id)
                     Dim manSRO = ConvertManagerTextToManagerSRO(frmManagerProps.ManagerPropsRow, id)
-                    Dim jdoc As String = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.App.Hashing.ManagerPair(Of Manager, ManagerSRO)(managerModel, manSRO))
+                    Dim jdoc As String = Newtonsoft.Json.JsonConvert.SerializeObject(New With {.manager = managerModel, .managerSRO = manSRO})
                     Return jdoc
                 End If
             Catch ex As Exception
@@ -534,7 +534,7 @@ Namespace CreditorClaims
                 If (frmContact.ShowDialog() = Windows.Forms.DialogResult.OK) Then
                     ' The court contact is read again by id after the dialog closes. The procedure
                     ' row loaded before the dialog only supplies contact_id.
-                    Dim jdoc As String = Newtonsoft.Json.JsonConvert.SerializeObject(New Global.Collections.CourtRef(Of Court)(ConvertCourtInfoTextToCourt(manProc)))
+                    Dim jdoc As String = Newtonsoft.Json.JsonConvert.SerializeObject(New With {.court = ConvertCourtInfoTextToCourt(manProc)})
                     Return jdoc
                 End If
             Catch ex As Exception

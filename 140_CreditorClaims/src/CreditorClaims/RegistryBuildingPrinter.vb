@@ -1,7 +1,7 @@
 Namespace CreditorClaims
     ''' <summary>
     ''' Prints the residential premises claims register, or a creditor's extract in the fund's
-    ''' format, from the options chosen in the q10 dialog.
+    ''' format, from the options chosen in the RegistryBuildingsParamsDialog.
     ''' </summary>
     Public Class RegistryBuildingPrinter
         Private Shared Logger As log4net.ILog = log4net.LogManager.GetLogger("RegistryBuildingMethods")
@@ -41,7 +41,7 @@ Namespace CreditorClaims
         Public Shared Sub PrintRegistryBuilding(ByVal idBankruptcy As Guid, ByVal dificationId As Guid, ByVal idDebtor As Guid, ByVal idSroMember As Guid, Optional ByVal parent As IWin32Window = Nothing)
 
             ' Nothing is printed unless the dialog closes with OK.
-            Dim vForm As New q10(idBankruptcy)
+            Dim vForm As New RegistryBuildingsParamsDialog(idBankruptcy)
 
             If vForm.ShowDialog(parent) = Windows.Forms.DialogResult.OK Then
 

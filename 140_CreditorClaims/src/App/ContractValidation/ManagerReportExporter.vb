@@ -60,7 +60,7 @@ Public Class ManagerReportExporter
         Try
 
             Dim schemaName As String = "report-scheme.xsd"
-            OBVEVO.CaseBook.Report.Xml.ReportInfoXmlBuilder.SaveXSDScheme(reportFolder, schemaName)
+            OBVEVO.DataExchange.Report.Xml.ReportInfoXmlBuilder.SaveXSDScheme(reportFolder, schemaName)
 
             Dim reportInfo As GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ = GARTARO.Data.CS.ManagerProcedure.Report.ManagerReportData.Prepare(row.manproc_id, DateTime.Now)
             ' UTF8Encoding(False) writes UTF-8 without a byte order mark, while the XML
@@ -77,7 +77,7 @@ Public Class ManagerReportExporter
             Dim xmlStream As New MemoryStream()
             ' The writer must be disposed before WriteTo so its buffered output reaches the memory
             ' stream.
-            Using xmlWriter = XmlWriter.Create(xmlStream, xmlSettings)
+            Using xmlWriter = System.Xml.XmlWriter.Create(xmlStream, xmlSettings)
                 reporSerializer.Serialize(xmlWriter, reportInfo)
             End Using
 
@@ -141,7 +141,7 @@ Public Class ManagerReportExporter
         Try
 
             Dim schemaName As String = "report-personal-scheme.xsd"
-            OBVEVO.CaseBook.Report.Xml.ReportInfoXmlBuilder.SaveXSDScheme(reportFolder, schemaName)
+            OBVEVO.DataExchange.Report.Xml.ReportInfoXmlBuilder.SaveXSDScheme(reportFolder, schemaName)
 
             Dim reportInfo As GARTARO.ReportPreviewPersonal.Report.Информация_для_отчета_АУ = GARTARO.ReportPreviewPersonal.Report.ManagerReportData.PreparePersonal(row.manproc_id, DateTime.Now)
             Dim xmlSettings As XmlWriterSettings = New XmlWriterSettings With {
@@ -154,7 +154,7 @@ Public Class ManagerReportExporter
             Dim reportSerializer = New XmlSerializer(reportInfo.GetType())
 
             Dim xmlStream As New MemoryStream()
-            Using xmlWriter = XmlWriter.Create(xmlStream, xmlSettings)
+            Using xmlWriter = System.Xml.XmlWriter.Create(xmlStream, xmlSettings)
                 reportSerializer.Serialize(xmlWriter, reportInfo)
             End Using
 

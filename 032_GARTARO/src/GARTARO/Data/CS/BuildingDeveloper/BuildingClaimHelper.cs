@@ -36,10 +36,10 @@ namespace GARTARO.Data.CS.BuildingDeveloper
             switch (claim.PremiseType)
             {
                 case PremiseTypeEnum.Flat:
-                case PremiseTypeEnum.ResidentialPremise:
+                case PremiseTypeEnum.NonResidential:
                     kind = "Требование о передаче нежилого помещения";
                     break;
-                case PremiseTypeEnum.ParkingPlace:
+                case PremiseTypeEnum.ParkingSpace:
                     kind = "Требование о передаче машино-места";
                     break;
                 default:

@@ -4,8 +4,6 @@ using GARTARO.Data.CS.PassportDocument;
 using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.BO.Base;
-using OBVEVO.Data.ToolLayersDS;
 using OBVEVO.Domain.Debtor.DebtorData;
 using OBVEVO.Domain.PassportDocument;
 using OBVEVO.Domain.RegistryBuilding.ExtractFund;
@@ -156,7 +154,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.Document
         /// <summary>
         /// Gets manager data
         /// </summary>
-        public Domain.Manager.ManagerData.ManagerFullInfo GetManagerInfo()
+        public OBVEVO.Domain.Manager.ManagerData.ManagerFullInfo GetManagerInfo()
         {
             return ManagerBO.GetManagerInfo(managerRow);
         }
