@@ -90,21 +90,21 @@ Partial Public Class FABaseGenerator
 			Case "FINANALIZ.PERIOD.END"
 				result = Me.FinAnalyzer.EndAnalisysDate.ToString("d")
 			Case "FINANALIZ.REQUIREDACTIVES"
-				result = Me.FinAnalyzer.GetValue("ExtrafloatingAssets").ToString
+				result = Me.FinAnalyzer.GetEndValue("ExtrafloatingAssets").ToString
 			Case "FINANALIZ.NDS"
-				result = Me.FinAnalyzer.GetValue("NDS").ToString
+				result = Me.FinAnalyzer.GetEndValue("NDS").ToString
 			Case "FINANALIZ.DEBITORDEBTS"
-				result = Me.FinAnalyzer.GetValue("LongtermReceivableAccounts").ToString
+				result = Me.FinAnalyzer.GetEndValue("LongtermReceivableAccounts").ToString
 			Case "FINANALIZ.PROPERTYTOSELL"
-				result = Me.FinAnalyzer.GetValue("BankruptEstate").ToString
+				result = Me.FinAnalyzer.GetEndValue("BankruptEstate").ToString
 			Case "FINANALIZ.COST"
-				result = Me.FinAnalyzer.GetFinancialIndicator("PrimeCost").ToString
+				result = Me.FinAnalyzer.GetTotalForZMU("PrimeCost").ToString
 			Case "FINANALIZ.VARIABLE_COST"
-				result = Me.FinAnalyzer.GetFinancialIndicator("VariableCost").ToString
+				result = Me.FinAnalyzer.GetTotalForZMU("VariableCost").ToString
 			Case "FINANALIZ.CONSTANT_COST"
-				result = Me.FinAnalyzer.GetFinancialIndicator("ConstantCost").ToString
+				result = Me.FinAnalyzer.GetTotalForZMU("ConstantCost").ToString
 			Case "FINANALIZ.RECEIPTS"
-				result = Me.FinAnalyzer.GetFinancialIndicator("NetReceipt").ToString
+				result = Me.FinAnalyzer.GetTotalForZMU("NetReceipt").ToString
 		End Select
 
 		Return result
@@ -114,7 +114,7 @@ Partial Public Class FABaseGenerator
 	Protected Function EvalBaseCoef(ByVal paramName As String) As String
 
 		' When GetIndex is 0, nothing is rendered for any coefficient.
-		If FinAnalyzer.GetIndex = 0 Then
+		If FinAnalyzer.GetStatesCount = 0 Then
 			Return String.Empty
 		End If
 
@@ -126,68 +126,68 @@ Partial Public Class FABaseGenerator
 		Select Case fieldName
 
 			Case "TF1" 'Величина активов 
-				Dim a = FinAnalyzer.GetCoef("TotalAssets")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("TotalAssets")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf1", a, False, False)
 			Case "TF2" 'Величина активов, вовлекаемых в выручку от основной деятельности
-				Dim a = FinAnalyzer.GetCoef("CorrectedExtrafloatingAssets")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("CorrectedExtrafloatingAssets")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf2", a, False, False)
 			Case "TF3" 'Величина текущих активов
-				Dim a = FinAnalyzer.GetCoef("FloatingAssets")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("FloatingAssets")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf3", a, False, False)
 			Case "TF4" 'Величина дебиторской задолженности
-				Dim a = FinAnalyzer.GetCoef("LongtermReceivableAccounts")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("LongtermReceivableAccounts")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf4", a, False, False)
 			Case "TF5" 'Величина быстро реализуемых активов
-				Dim a = FinAnalyzer.GetCoef("QuickAssets")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("QuickAssets")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf5", a, False, False)
 			Case "TF6" 'Величина быстро реализуемых активов (дебиторская задолженность не включается)
-				Dim a = FinAnalyzer.GetCoef("QuickFloatingAssets")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("QuickFloatingAssets")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf6", a, False, False)
 			Case "TF7" 'Величина краткосрочной дебиторской задолженности
-				Dim a = FinAnalyzer.GetCoef("ShorttermReceivableAccounts")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("ShorttermReceivableAccounts")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf7", a, False, False)
 			Case "TF8" 'Величина возвратных активов (только являющихся оборотными)
-				Dim a = FinAnalyzer.GetCoef("PotentiallyReturnableFloatingAssets")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("PotentiallyReturnableFloatingAssets")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf8", a, False, False)
 			Case "TF9" 'Величина внутренних источников финансирования
-				Dim a = FinAnalyzer.GetCoef("InternalFunds")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("InternalFunds")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf9", a, False, False)
 			Case "TF10" 'Величина обязательств
-				Dim a = FinAnalyzer.GetCoef("Obligations")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("Obligations")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf10", a, False, False)
 			Case "TF11" 'Величина долгосрочных обязательств
-				Dim a = FinAnalyzer.GetCoef("LongtermObligations")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("LongtermObligations")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf11", a, False, False)
 			Case "TF12" 'Величина краткосрочных обязательств
-				Dim a = FinAnalyzer.GetCoef("CurrentObligations")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("CurrentObligations")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf12", a, False, False)
 			Case "TF13" 'Величина чистой выручки
-				Dim a = FinAnalyzer.GetCoef("NetReceipt")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("NetReceipt")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf13", a, False, False)
 			Case "TF14" 'Величина валовой выручки
-				Dim a = FinAnalyzer.GetCoef("GrossReceipt")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("GrossReceipt")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf14", a, False, False)
 			Case "TF15" 'Величина средне-месячной выручки за период
-				Dim a = FinAnalyzer.GetCoef("MonthlyAveragedReceipt")
-				AppendCoefTable(sb, a, False, True)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("MonthlyAveragedReceipt")
+				FillDateStructureHTML(sb, a, False, True)
 				GenerateImage(sb, "tf15", a, True, False)
 			Case "TF16" 'Величина чистой прибыли
-				Dim a = FinAnalyzer.GetCoef("NetProfit")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("NetProfit")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf16", a, False, False)
 		End Select
 
@@ -197,7 +197,7 @@ Partial Public Class FABaseGenerator
 
 	Protected Function EvalSolvencyCoef(ByVal paramName As String) As String
 
-		If FinAnalyzer.GetIndex = 0 Then
+		If FinAnalyzer.GetStatesCount = 0 Then
 			Return String.Empty
 		End If
 
@@ -207,20 +207,20 @@ Partial Public Class FABaseGenerator
 		Select Case fieldName
 
 			Case "TF17" 'Коэфициент абсолютной ликвидности
-				Dim a = FinAnalyzer.GetCoef("AbsoluteLiquidityCoef")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("AbsoluteLiquidityCoef")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf17", a, True, False)
 			Case "TF18" 'Коэфициент текущей ликвидности
-				Dim a = FinAnalyzer.GetCoef("CurrentLiquidityCoef")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("CurrentLiquidityCoef")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf18", a, True, False)
 			Case "TF19" 'Коэфициент обеспеченности обязательств
-				Dim a = FinAnalyzer.GetCoef("ObligationSecurityCoef")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("ObligationSecurityCoef")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf19", a, True, False)
 			Case "TF20" 'Коэфициент текущей платёжеспособности
-				Dim a = FinAnalyzer.GetCoef("CurrentSolvencyCoef")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("CurrentSolvencyCoef")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf20", a, True, False)
 		End Select
 
@@ -230,7 +230,7 @@ Partial Public Class FABaseGenerator
 
 	Protected Function EvalStabilityCoef(ByVal paramName As String) As String
 
-		If FinAnalyzer.GetIndex = 0 Then
+		If FinAnalyzer.GetStatesCount = 0 Then
 			Return String.Empty
 		End If
 
@@ -240,20 +240,20 @@ Partial Public Class FABaseGenerator
 		Select Case fieldName
 
 			Case "TF21" 'Коэфициент автономии
-				Dim a = FinAnalyzer.GetCoef("AutonomyCoef")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("AutonomyCoef")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf21", a, True, False)
 			Case "TF22" 'Коэфициент обеспеченности собственными оборотными средствами
-				Dim a = FinAnalyzer.GetCoef("InternalFundsSecurityCoef")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("InternalFundsSecurityCoef")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf22", a, True, False)
 			Case "TF23" 'Доля просроченной задолженности
-				Dim a = FinAnalyzer.GetCoef("ExpiredDebtsFraction")
-				AppendCoefTable(sb, a, True, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("ExpiredDebtsFraction")
+				FillDateStructureHTML(sb, a, True, False)
 				GenerateImage(sb, "tf23", a, False, True)
 			Case "TF24" 'Доля дебиторской задолженности
-				Dim a = FinAnalyzer.GetCoef("ReceivableAccountsFraction")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("ReceivableAccountsFraction")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf24", a, True, False)
 		End Select
 
@@ -263,7 +263,7 @@ Partial Public Class FABaseGenerator
 
 	Protected Function EvalActivityCoef(ByVal paramName As String) As String
 
-		If FinAnalyzer.GetIndex = 0 Then
+		If FinAnalyzer.GetStatesCount = 0 Then
 			Return String.Empty
 		End If
 
@@ -272,12 +272,12 @@ Partial Public Class FABaseGenerator
 
 		Select Case fieldName
 			Case "TF25" 'Рентабельности активов (за анализируемый период) - ROA 
-				Dim a = FinAnalyzer.GetCoef("ROA")
-				AppendCoefTable(sb, a, True, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("ROA")
+				FillDateStructureHTML(sb, a, True, False)
 				GenerateImage(sb, "tf25", a, False, True)
 			Case "TF26" 'Рентабельности продаж чистой прибыли 
-				Dim a = FinAnalyzer.GetCoef("NetProfitNorm")
-				AppendCoefTable(sb, a, True, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("NetProfitNorm")
+				FillDateStructureHTML(sb, a, True, False)
 				GenerateImage(sb, "tf26", a, False, True)
 		End Select
 
@@ -286,7 +286,7 @@ Partial Public Class FABaseGenerator
 
 	Protected Function EvalFictbankruptCoef(ByVal paramName As String) As String
 
-		If FinAnalyzer.GetIndex = 0 Then
+		If FinAnalyzer.GetStatesCount = 0 Then
 			Return String.Empty
 		End If
 
@@ -295,16 +295,16 @@ Partial Public Class FABaseGenerator
 
 		Select Case fieldName
 			Case "TF30" 'Коэффициент обеспеченности обязательств собственными средствами
-				Dim a = FinAnalyzer.GetCoef("ObligationsSecurityTotalCoef")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("ObligationsSecurityTotalCoef")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf30", a, True, False)
 			Case "TF31" 'Коэффициент текущей платежеспособности с учетом возвратных/ только дебиторской задолженности
-				Dim a = FinAnalyzer.GetCoef("ObligationsSecurityFloatingCoef")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("ObligationsSecurityFloatingCoef")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf31", a, True, False)
 			Case "TF32" 'Наличие совокупных пассивов существенно меньше или превышает величину уставного капитала
-				Dim a = FinAnalyzer.GetCoef("NetAssets")
-				AppendCoefTable(sb, a, False, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("NetAssets")
+				FillDateStructureHTML(sb, a, False, False)
 				GenerateImage(sb, "tf32", a, False, False)
 		End Select
 
@@ -314,7 +314,7 @@ Partial Public Class FABaseGenerator
 
        Protected Function EvalAssets(ByVal paramName As String) As String
 
-           If FinAnalyzer.GetIndex = 0 Then
+           If FinAnalyzer.GetStatesCount = 0 Then
                Return String.Empty
            End If
 
@@ -342,62 +342,62 @@ Partial Public Class FABaseGenerator
                    ' Each GetFormatedRows call walks the same period list with the same
                    ' six-per-row rule. The date list and every value list therefore always have
                    ' the same number of entries.
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
 
                    cap = "Нематериальные активы"
                    InpRows = GetFormatedRows("b1110", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Основные средства"
                    InpRows = GetFormatedRows("b1150", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Дох. вложения в мат. ценности"
                    InpRows = GetFormatedRows("b1160", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Долгоср. фин. вложения"
                    InpRows = GetFormatedRows("b1170", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Отложенные налоговые активы"
                    InpRows = GetFormatedRows("b1180", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
 
                    cap = "<b>2. Оборотные активы</b>"
                    InpRows = GetFormatedRows("b1200", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Запасы"
                    InpRows = GetFormatedRows("b1210", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "НДС"
                    InpRows = GetFormatedRows("b1220", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Дебиторская задолженность"
                    InpRows = GetFormatedRows("b1230", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Краткоср. фин. вложения"
                    InpRows = GetFormatedRows("b1240", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Денежные средства"
                    InpRows = GetFormatedRows("b1250", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Прочие оборотные активы"
                    InpRows = GetFormatedRows("b1260", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
 
                    cap = "<b>Совокупные активы</b>"
                    InpRows = GetFormatedRows("b1600", "Значение <br>(уд. вес, %)", True, "b1600")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    sb.Append(headerEnd)
                Case "TF28" 'Состав имущества должника
                    Dim rows As ArrayList = GetFormatedRows("date_pick", "Отчётный период")
                    sb.Append(headerStart)
                    Dim cap As String = "Собственный капитал"
                    Dim InpRows = GetFormatedRows("b1300", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Заемный капитал"
                    InpRows = GetFormatedRows("TF28_loan_capital", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "ВСЕГО"
                    InpRows = GetFormatedRows("b1700", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    sb.Append(headerEnd)
                Case "TF29" 'Причины увеличения или уменьшения стоимости имущества
                    Dim rows As ArrayList = GetFormatedRows("date_pick", "Период")
@@ -405,40 +405,40 @@ Partial Public Class FABaseGenerator
                    sb.Append(headerStart)
                    Dim cap As String = "<b>Капитал и резервы</b>"
                    Dim InpRows = GetFormatedRows("b1300", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Уставный капитал"
                    InpRows = GetFormatedRows("b1310", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Собственные акции, выкупленные у акционеров"
                    InpRows = GetFormatedRows("b1320", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Переоценка внеоборотных активов"
                    InpRows = GetFormatedRows("b1340", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Добавочный капитал (без переоценки)"
                    InpRows = GetFormatedRows("b1350", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Резервный капитал"
                    InpRows = GetFormatedRows("b1360", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Нераспр. прибыль (непокрытый убыток)"
                    InpRows = GetFormatedRows("b1370", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "<b>Долгосрочные обязательства</b>"
                    InpRows = GetFormatedRows("b1400", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "<b>Краткосрочные обязательства</b>"
                    InpRows = GetFormatedRows("b1500", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Кредиторская задолженность"
                    InpRows = GetFormatedRows("b1520", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "Заемные средства"
                    InpRows = GetFormatedRows("b1510", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "<b>Совокупные пассивы</b>"
                    InpRows = GetFormatedRows("b1700", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    sb.Append(headerEnd)
                Case "TF33"
                    Dim rows As ArrayList = GetFormatedRows("date_pick", "Баланс. стоим. на")
@@ -446,16 +446,16 @@ Partial Public Class FABaseGenerator
                    Dim cap As String = "<b>Основные средства</b>"
                    ' Here the shares are taken against b1150, not against total assets.
                    Dim InpRows = GetFormatedRows("b1150", "Значение <br>(уд. вес, %)", True, "vsego")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "<b>Нематериальные поисковые активы</b>"
                    InpRows = GetFormatedRows("b1130", "Значение <br>(уд. вес, %)", True, "vsego")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "<b>Материальные поисковые активы</b>"
                    InpRows = GetFormatedRows("b1140", "Значение <br>(уд. вес, %)", True, "vsego")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "<b>ВСЕГО</b>"
                    InpRows = GetFormatedRows("vsego", "Значение <br>(уд. вес, %)", True, "vsego")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    sb.Append(headerEnd)
            End Select
 
@@ -465,7 +465,7 @@ Partial Public Class FABaseGenerator
 
 	Protected Function EvalLiabilities(ByVal paramName As String) As String
 
-		If FinAnalyzer.GetIndex = 0 Then
+		If FinAnalyzer.GetStatesCount = 0 Then
 			Return String.Empty
 		End If
            Dim headerStart As String = "<table border=""1"" cellspacing=""0"" cellpadding=""3"">"
@@ -510,7 +510,7 @@ Partial Public Class FABaseGenerator
                        ' The debtor chart needs at least two debtors. Otherwise only the table is
                        ' written.
                        If nbs.Count >= 2 Then
-                           sb.Append(Me.CreateImageTag(GetImageCode(" ", nbs, SupportFolderName, "tf34", False, False, True, False, False), 640, 240))
+                           sb.Append(Me.CreateImageTag(CreateD(" ", nbs, SupportFolderName, "tf34", False, False, True, False, False), 640, 240))
                        End If
                    End If
 			Case "TF35" 'Кредиторы должника
@@ -520,43 +520,43 @@ Partial Public Class FABaseGenerator
 				sb.Append(headerStart)
 				Dim cap As String = "Долгосрочные заемные средства"
 				Dim InpRows = GetFormatedRows("b1410", "Значение")
-				ArrayCopy(cap, sb, rows, InpRows)
+				AddString(cap, sb, rows, InpRows)
 				cap = "Прочие долгосрочные обязательства"
 				InpRows = GetFormatedRows("b1450", "Значение")
-				ArrayCopy(cap, sb, rows, InpRows)
+				AddString(cap, sb, rows, InpRows)
 				cap = "Краткосрочные заемные средства"
 				InpRows = GetFormatedRows("b1510", "Значение")
-				ArrayCopy(cap, sb, rows, InpRows)
+				AddString(cap, sb, rows, InpRows)
 				cap = "Кредиторская задолженность"
 				InpRows = GetFormatedRows("b1520", "Значение")
-				ArrayCopy(cap, sb, rows, InpRows)
+				AddString(cap, sb, rows, InpRows)
 				cap = "Доходы будущих периодов"
 				InpRows = GetFormatedRows("b1530", "Значение")
-				ArrayCopy(cap, sb, rows, InpRows)
+				AddString(cap, sb, rows, InpRows)
                    cap = "Прочие обязательства"
                    InpRows = GetFormatedRows("b1550", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    cap = "<b>ВСЕГО</b>"
                    InpRows = GetFormatedRows("TF36_VSEGO", "Значение")
-                   ArrayCopy(cap, sb, rows, InpRows)
+                   AddString(cap, sb, rows, InpRows)
                    sb.Append(headerEnd)
 			Case "TF36_1" 'Соотношение объемов имущества, полученного должником в долг 
-				Dim a = FinAnalyzer.GetCoef("DebtsFraction")
-				AppendCoefTable(sb, a, True, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("DebtsFraction")
+				FillDateStructureHTML(sb, a, True, False)
 				GenerateImage(sb, "tf36_1", a, False, True)
 			Case "TF37"
 				Dim rows As ArrayList = GetFormatedRows("date_pick", "Период")
 				sb.Append(headerStart)
 				Dim cap As String = "Кредиторская задолженность"
 				Dim InpRows = GetFormatedRows("b1520", "Значение")
-				ArrayCopy(cap, sb, rows, InpRows)
+				AddString(cap, sb, rows, InpRows)
 				cap = "<b>ВСЕГО</b>"
 				InpRows = GetFormatedRows("TF37_VSEGO", "Значение")
-				ArrayCopy(cap, sb, rows, InpRows)
+				AddString(cap, sb, rows, InpRows)
 				sb.Append(headerEnd)
 			Case "TF37_1" 'Рассчитывается как отношение кредиторской задолженности за отчётный период к краткосрочный обязательствам (в целом). Результат выводится в процентах.
-				Dim a = FinAnalyzer.GetCoef("ShorttermDebtsFraction")
-				AppendCoefTable(sb, a, True, False)
+				Dim a = FinAnalyzer.GetTotalCurvePoints("ShorttermDebtsFraction")
+				FillDateStructureHTML(sb, a, True, False)
 				GenerateImage(sb, "tf37_1", a, False, True)
 		End Select
 
@@ -566,11 +566,11 @@ Partial Public Class FABaseGenerator
 	Protected Function EvalOperatedActivity() As String
 		If ImageLevel = ImageGenerationLevel.All Then
 			Dim sb As New Text.StringBuilder
-			Dim a As New CrossValue(FinAnalyzer.GetFinancialIndicator("NetReceipt"), _
-									FinAnalyzer.GetFinancialIndicator("VariableCost"), _
-									FinAnalyzer.GetFinancialIndicator("ConstantCost"), _
+			Dim a As New CrossValue(FinAnalyzer.GetTotalForZMU("NetReceipt"), _
+									FinAnalyzer.GetTotalForZMU("VariableCost"), _
+									FinAnalyzer.GetTotalForZMU("ConstantCost"), _
 									FACache.Finanaliz(0).unit)
-			sb.Append(Me.CreateImageTag(GetImageCode(" ", a, SupportFolderName, "tf38", False, False, False, True, True), 640, 480))
+			sb.Append(Me.CreateImageTag(CreateD(" ", a, SupportFolderName, "tf38", False, False, False, True, True), 640, 480))
 			Return sb.ToString
 		End If
 		' Unlike the other Eval methods, this returns Nothing rather than an empty string when
@@ -586,7 +586,7 @@ Partial Public Class FABaseGenerator
 		' A chart is drawn only when images are fully enabled and there are at least two
 		' points. A single period gives a table without a chart.
 		If ImageLevel = ImageGenerationLevel.All AndAlso data.Count >= 2 Then
-			output.Append(Me.CreateImageTag(GetImageCode(" ", data, SupportFolderName, name, _
+			output.Append(Me.CreateImageTag(CreateD(" ", data, SupportFolderName, name, _
 											FormatWithScale, FormatAsPercent, _
 											False, True, False), 640, 480))
 		End If
@@ -674,9 +674,9 @@ Partial Public Class FABaseGenerator
 					v = 100.0
 					value = valueD
 				End If
-				val = val & FormatValueCell(value, b, v)
+				val = val & GetDateInHtml(value, b, v)
 			Else
-				val = val & FormatValueCell(value, b, -1.0)
+				val = val & GetDateInHtml(value, b, -1.0)
 			End If
 NoData:
 			If b Then

@@ -70,64 +70,64 @@ Public Class FBGenerator
     ''' </summary>
     Private Function AbsLiquidCashTotRiskyAssetsCoef(ByVal name_up As String) As String
         Dim sret As New System.Text.StringBuilder
-        If FinAnalyzer.MaxPeriodOrder > 0 Then
+        If FinAnalyzer.GetStatesCount > 0 Then
             Select Case name_up
                 Case "FICTBANKRUPT.KABL.MAX"
                     sret.Append(FinAnalyzer.GetMaxValue("AbsoluteLiquidityCoef"))
                 Case "FICTBANKRUPT.KABL.BEGIN"
-                    sret.Append(FinAnalyzer.GetBeginValue("AbsoluteLiquidityCoef"))
+                    sret.Append(FinAnalyzer.GetStartValue("AbsoluteLiquidityCoef"))
                 Case "FICTBANKRUPT.KABL.END"
-                    sret.Append(FinAnalyzer.GetEditedEndValue("AbsoluteLiquidityCoef"))
+                    sret.Append(FinAnalyzer.GetEndValue("AbsoluteLiquidityCoef"))
                 Case "FICTBANKRUPT.KABL.END_PERCENT"
                     ' The end value is shown as a percent rounded to two places, e.g. 0.0567
                     ' gives 5.67.
-                    sret.Append(Math.Round(100 * FinAnalyzer.GetEditedEndValue("AbsoluteLiquidityCoef"), 2))
+                    sret.Append(Math.Round(100 * FinAnalyzer.GetEndValue("AbsoluteLiquidityCoef"), 2))
                 Case "FICTBANKRUPT.KABL.RATE.DESC"
                     AppendRateDescText(sret, "AbsoluteLiquidityCoef")
                 Case "FICTBANKRUPT.KABL.RATE.VALUE"
-                    sret.Append(FinAnalyzer.GetRateValue("AbsoluteLiquidityCoef"))
+                    sret.Append(FinAnalyzer.GetRightWidth("AbsoluteLiquidityCoef"))
                 Case "FICTBANKRUPT.KCURL.BEGIN"
-                    sret.Append(FinAnalyzer.GetBeginValue("CurrentLiquidityCoef"))
+                    sret.Append(FinAnalyzer.GetStartValue("CurrentLiquidityCoef"))
                 Case "FICTBANKRUPT.KCURL.END"
-                    sret.Append(FinAnalyzer.GetEditedEndValue("CurrentLiquidityCoef"))
+                    sret.Append(FinAnalyzer.GetEndValue("CurrentLiquidityCoef"))
                 Case "FICTBANKRUPT.KCURL.RATE.DESC"
                     AppendRateDescText(sret, "CurrentLiquidityCoef")
                 Case "FICTBANKRUPT.KCURL.RATE.VALUE"
-                    sret.Append(FinAnalyzer.GetRateValue("CurrentLiquidityCoef"))
+                    sret.Append(FinAnalyzer.GetRightWidth("CurrentLiquidityCoef"))
                 Case "FICTBANKRUPT.KCURL.CONCLUSION"
                     ' A value of exactly 1 counts as sufficiency. The words are case forms
                     ' that fit the surrounding template sentence.
-                    If FinAnalyzer.GetEditedEndValue("CurrentLiquidityCoef") >= 1 Then
+                    If FinAnalyzer.GetEndValue("CurrentLiquidityCoef") >= 1 Then
                         sret.Append("достаточности")
                     Else
                         sret.Append("нехватке")
                     End If
                 Case "FICTBANKRUPT.KOBLIGATION_SECURITY.BEGIN"
-                    sret.Append(FinAnalyzer.GetBeginValue("ObligationSecurityCoef"))
+                    sret.Append(FinAnalyzer.GetStartValue("ObligationSecurityCoef"))
                 Case "FICTBANKRUPT.KOBLIGATION_SECURITY.END"
-                    sret.Append(FinAnalyzer.GetEditedEndValue("ObligationSecurityCoef"))
+                    sret.Append(FinAnalyzer.GetEndValue("ObligationSecurityCoef"))
                 Case "FICTBANKRUPT.KOBLIGATION_SECURITY.RATE.DESC"
                     AppendRateDescText(sret, "ObligationSecurityCoef")
                 Case "FICTBANKRUPT.KOBLIGATION_SECURITY.RATE.VALUE"
-                    sret.Append(FinAnalyzer.GetRateValue("ObligationSecurityCoef"))
+                    sret.Append(FinAnalyzer.GetRightWidth("ObligationSecurityCoef"))
                 Case "FICTBANKRUPT.KOBLIGATION_SECURITY.CONCLUSION"
                     ' Same threshold as the current liquidity conclusion: 1 or more reads as
                     ' sufficient.
-                    If FinAnalyzer.GetEditedEndValue("ObligationSecurityCoef") >= 1 Then
+                    If FinAnalyzer.GetEndValue("ObligationSecurityCoef") >= 1 Then
                         sret.Append("достаточной")
                     Else
                         sret.Append("недостаточной")
                     End If
                 Case "FICTBANKRUPT.KURRENT_SOLVENCY.BEGIN"
-                    sret.Append(FinAnalyzer.GetBeginValue("CurrentSolvencyCoef"))
+                    sret.Append(FinAnalyzer.GetStartValue("CurrentSolvencyCoef"))
                 Case "FICTBANKRUPT.KURRENT_SOLVENCY.END"
-                    sret.Append(FinAnalyzer.GetEditedEndValue("CurrentSolvencyCoef"))
+                    sret.Append(FinAnalyzer.GetEndValue("CurrentSolvencyCoef"))
                 Case "FICTBANKRUPT.KURRENT_SOLVENCY.RATE.CHANGED"
                     AppendRateChangedtext(sret, "CurrentSolvencyCoef")
                 Case "FICTBANKRUPT.KURRENT_SOLVENCY.RATE.DESC"
                     AppendRateDescText(sret, "CurrentSolvencyCoef")
                 Case "FICTBANKRUPT.KURRENT_SOLVENCY.RATE.VALUE"
-                    sret.Append(FinAnalyzer.GetRateValue("CurrentSolvencyCoef"))
+                    sret.Append(FinAnalyzer.GetRightWidth("CurrentSolvencyCoef"))
                 Case Else
                     ' Reached only if a name is added to the outer Select without a matching
                     ' case here. The marker text then appears in the document.
@@ -142,14 +142,14 @@ Public Class FBGenerator
     ''' change percent. A rate of exactly 100 yields the growth word.
     ''' </summary>
     Private Sub AppendRateDescText(ByVal builder As System.Text.StringBuilder, ByVal arg As String)
-        builder.Append(IIf(FinAnalyzer.GetRateValue(arg) >= 100, "роста", "снижения"))
+        builder.Append(IIf(FinAnalyzer.GetRightWidth(arg) >= 100, "роста", "снижения"))
     End Sub
 
     ''' <summary>
     ''' A change of exactly zero is worded as an increase.
     ''' </summary>
     Friend Sub AppendRateChangedtext(ByVal builder As System.Text.StringBuilder, ByVal arg As String)
-        builder.Append(IIf(FinAnalyzer.GetChangeValuePercent(arg) >= 0, "возрос", "снизился"))
+        builder.Append(IIf(FinAnalyzer.GetRelWidth(arg) >= 0, "возрос", "снизился"))
     End Sub
 
 End Class

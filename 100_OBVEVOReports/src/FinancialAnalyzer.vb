@@ -26,14 +26,14 @@ Public Class FinancialAnalyzer
     'Первое состояние
     Friend Function GetStartValue(ByVal field As String) As Double
         ' Returns 0 when there are no states.
-        Return If(fStates.Count > 0, Math.Round(CType(fStates(0), FinancialState).GetValue(field), 2), 0.0R)
+        Return If(fStates.Count > 0, Math.Round(CType(fStates(0), FinancialState).GetParameter(field), 2), 0.0R)
     End Function
 
     'Последнее состояние
     Friend Function GetEndValue(ByVal field As String) As Double
         Dim cCount As Integer = fStates.Count
 
-        Return If(cCount > 0, Math.Round(CType(fStates(cCount - 1), FinancialState).GetValue(field), 2), 0.0R)
+        Return If(cCount > 0, Math.Round(CType(fStates(cCount - 1), FinancialState).GetParameter(field), 2), 0.0R)
     End Function
 
     ''' <summary>
@@ -42,7 +42,7 @@ Public Class FinancialAnalyzer
     Friend Function GetTotalForState(ByVal field As String) As Double
         Dim Result As Double = 0.0R
         For Each ds As FinancialState In fStates
-            Result += ds.GetValue(field)
+            Result += ds.GetParameter(field)
         Next
         Result = Math.Round(Result, 2)
         Return Result
@@ -53,7 +53,7 @@ Public Class FinancialAnalyzer
         ' it returns 0.
         Dim Result As Double = 0.0R
         For Each ds As FinancialState In fStates
-            Result = Math.Max(ds.GetValue(field), Result)
+            Result = Math.Max(ds.GetParameter(field), Result)
         Next
         Result = Math.Round(Result, 2)
         Return Result
@@ -100,7 +100,7 @@ Public Class FinancialAnalyzer
     Friend Function GetTotalCurvePoints(ByVal field As String) As DateValueSeries
         Dim cPoints As New DateValueSeries
         For Each ds As FinancialState In fStates
-            cPoints.Add(ds.AtDate, ds.GetValue(field))
+            cPoints.Add(ds.AtDate, ds.GetParameter(field))
         Next
         Return cPoints
     End Function
@@ -243,9 +243,9 @@ Public Class FinancialAnalyzer
                 Dim debitorDirty As Double = pritem.claim_sum - Global.Reports.RegistryReport.GetClaimSumPaid(pritem.claim_id, _EndRegistryDate, providers)
 
                 If addPenalties Then
-                    Global.CreditorComposition.addTF35Row(sb, temp, debitorDirty, 0, TotalWithPenalties, True)
+                    FAHelper.AddStringSmart(sb, temp, debitorDirty, 0, TotalWithPenalties, True)
                 Else
-                    Global.CreditorComposition.addTF35Row(sb, temp, debitorDirty, total, TotalWithPenalties, False)
+                    FAHelper.AddStringSmart(sb, temp, debitorDirty, total, TotalWithPenalties, False)
                 End If
 
             Next
@@ -263,10 +263,10 @@ Public Class FinancialAnalyzer
             For Index As Integer = 0 To fStates.Count - 2
                 Dim ds As FinancialState = DirectCast(fStates.Item(Index), FinancialState)
                 If ds.AtDate.DayOfYear = 1 Then
-                    Result += Math.Round(ds.GetValue(field), 2)
+                    Result += Math.Round(ds.GetParameter(field), 2)
                 End If
             Next Index
         End If
-        Return If(fStates.Count > 0, Result + Math.Round(DirectCast(fStates.Item(fStates.Count - 1), FinancialState).GetValue(field), 2), Result)
+        Return If(fStates.Count > 0, Result + Math.Round(DirectCast(fStates.Item(fStates.Count - 1), FinancialState).GetParameter(field), 2), Result)
     End Function
 End Class

@@ -69,33 +69,33 @@ Public Class VUGenerator
                 o = ChangeDesc("PermanentAssets")
             Case "VUPLAN.PERMANENT_ASSETS.CHANGE.VALUE"
                 ' The sign is dropped here because the DESC key states the direction in words.
-                o = Math.Abs(FinAnalyzer.ChangeValue("PermanentAssets")).ToString
+                o = Math.Abs(FinAnalyzer.GetAbsWidth("PermanentAssets")).ToString
             Case "VUPLAN.PERMANENT_ASSETS.CHANGE.VALUE_PERCENT"
-                o = Math.Abs(FinAnalyzer.ChangeValuePercent("PermanentAssets")).ToString
+                o = Math.Abs(FinAnalyzer.GetRelWidth("PermanentAssets")).ToString
             Case "VUPLAN.FUNDS.CHANGE.DESC"
                 o = ChangeDesc("Funds")
             Case "VUPLAN.FUNDS.CHANGE.VALUE"
-                o = Math.Abs(FinAnalyzer.ChangeValue("Funds")).ToString
+                o = Math.Abs(FinAnalyzer.GetAbsWidth("Funds")).ToString
             Case "VUPLAN.FUNDS.CHANGE.VALUE_PERCENT"
-                o = Math.Abs(FinAnalyzer.ChangeValuePercent("Funds")).ToString
+                o = Math.Abs(FinAnalyzer.GetRelWidth("Funds")).ToString
             Case "VUPLAN.SHORT_TERM_INVESTMENTS.CHANGE.DESC"
                 o = ChangeDesc("ShortTermInvestments")
             Case "VUPLAN.SHORT_TERM_INVESTMENTS.CHANGE.VALUE"
-                o = Math.Abs(FinAnalyzer.ChangeValue("ShortTermInvestments")).ToString
+                o = Math.Abs(FinAnalyzer.GetAbsWidth("ShortTermInvestments")).ToString
             Case "VUPLAN.SHORT_TERM_INVESTMENTS.CHANGE.VALUE_PERCENT"
-                o = Math.Abs(FinAnalyzer.ChangeValuePercent("ShortTermInvestments")).ToString
+                o = Math.Abs(FinAnalyzer.GetRelWidth("ShortTermInvestments")).ToString
             Case "VUPLAN.ACCOUNTS_RECEIVABLE.CHANGE.DESC"
                 o = ChangeDesc("ReceivableAccounts")
             Case "VUPLAN.ACCOUNTS_RECEIVABLE.CHANGE.VALUE"
-                o = Math.Abs(FinAnalyzer.ChangeValue("ReceivableAccounts")).ToString
+                o = Math.Abs(FinAnalyzer.GetAbsWidth("ReceivableAccounts")).ToString
             Case "VUPLAN.ACCOUNTS_RECEIVABLE.CHANGE.VALUE_PERCENT"
-                o = Math.Abs(FinAnalyzer.ChangeValuePercent("ReceivableAccounts")).ToString
+                o = Math.Abs(FinAnalyzer.GetRelWidth("ReceivableAccounts")).ToString
             Case "VUPLAN.RESOURCES.CHANGE.DESC"
                 o = ChangeDesc("Resources")
             Case "VUPLAN.RESOURCES.CHANGE.VALUE"
-                o = Math.Abs(FinAnalyzer.ChangeValue("Resources")).ToString
+                o = Math.Abs(FinAnalyzer.GetAbsWidth("Resources")).ToString
             Case "VUPLAN.RESOURCES.CHANGE.VALUE_PERCENT"
-                o = Math.Abs(FinAnalyzer.ChangeValuePercent("Resources")).ToString
+                o = Math.Abs(FinAnalyzer.GetRelWidth("Resources")).ToString
             Case "VUPLAN.SALES.VOLUME.ACTUAL", "VUPLAN.SALES.VOLUME.PLAN"
                 ' Both sales keys produce the same table. Data is Nothing, so every value cell
                 ' is empty.
@@ -595,7 +595,7 @@ Public Class VUGenerator
 
     Friend Function ChangeDesc(ByVal value As String) As String
         ' Zero change counts as an increase.
-        Return IIf(FinAnalyzer.ChangeValue(value) >= 0, "возросла", "снизилась")
+        Return IIf(FinAnalyzer.GetAbsWidth(value) >= 0, "возросла", "снизилась")
     End Function
 
 End Class

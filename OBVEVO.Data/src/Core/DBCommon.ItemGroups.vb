@@ -224,6 +224,22 @@ Partial Module DBCommon
         Dwelling = 108
         ProductionFacility = 109
         House = 110
+        ' r3e: the groups the external management plan (100 VUGenerator) lists the debtor's
+        ' premises and land under, and leaves out of the property summary (hidden property for sale,
+        ' the analysis' own group, optional documents and items); no system row stands for them in
+        ' the schema, and their ids (from the value) collide with no EnumGuid.
+        PropertyPlace = 141
+        PropertyPlace_Land = 142
+        PropertyPlace_Building = 143
+        PropertyPlace_Constructions = 144
+        PropertyPlace_TransmissionDevices = 145
+        PropertyPlace_MachineCarFleet = 146
+        PropertyPlace_MachineEquipment = 147
+        PropertyPlace_Unfinished = 148
+        PropertyForSaleHidden = 149
+        PropertyForAnaliz = 150
+        OptDocs = 151
+        OptItems = 152
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>

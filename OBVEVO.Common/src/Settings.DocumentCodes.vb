@@ -1,0 +1,24 @@
+''' <summary>
+''' Codes of the document templates the financial-analysis generators and the registry before the
+''' liquidation quota are built from (a template's code is its number as a Guid, see
+''' Util.ConvertLongToGuid). The sources give no numbers for these templates: the ones here collide
+''' with no other template code.
+''' </summary>
+Partial Public Class Settings
+
+    ''' <summary>Financial analysis of a legal entity.</summary>
+    Public Shared ReadOnly FINANALIZ_CODE_2 As Guid = Util.ConvertLongToGuid(20101)
+
+    ''' <summary>Conclusion on signs of fictitious bankruptcy.</summary>
+    Public Shared ReadOnly FICTBANKRUPT As Guid = Util.ConvertLongToGuid(20102)
+
+    ''' <summary>External management plan.</summary>
+    Public Shared ReadOnly VUPLAN As Guid = Util.ConvertLongToGuid(20103)
+
+    ''' <summary>Registry of the claims before the liquidation quota.</summary>
+    Public Shared ReadOnly PRIOR_LIQUIDATION_QUOTA_REGISTRY As Guid = Util.ConvertLongToGuid(20104)
+
+    ''' <summary>Extract from the registry of the claims before the liquidation quota.</summary>
+    Public Shared ReadOnly PRIOR_LIQUIDATION_QUOTA_REGISTRY_EXTRACT As Guid = Util.ConvertLongToGuid(20105)
+
+End Class
