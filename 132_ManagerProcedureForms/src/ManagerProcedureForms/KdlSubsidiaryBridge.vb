@@ -192,7 +192,7 @@ Namespace ManagerProcedureForms
 
                     Dim fullName As String = StringUtils.FullName(namFirst, namMiddle, namLast)
 
-                    Using pfm As New SubsidiaryDialog(False, fullName, False, info)
+                    Using pfm As New SubsidiaryPersonsForm(False, fullName, False, info)
                         Dim r As DialogResult = pfm.ShowDialog(owner)
 
                         If r = System.Windows.Forms.DialogResult.OK Then

@@ -393,7 +393,6 @@ Namespace CreditorClaims
 
                 Else
                     Dim personData As New DebtorPhysicalModel()
-                    personData.GetEmptyDebtorPhysicalModel()
                     model.PersonData = personData
                 End If
 

@@ -224,8 +224,8 @@ Public Class SubsidiaryBridge : Implements ISubsidiaryBridge
 
         ' Only this one procedure is sent, and every send and sync option is off. The run
         ' therefore covers only control persons.
-        Dim tfp As New List(Of DataTransferProcedureInfoShort)
-        Dim res As New DataTransferProcedureInfoShort
+        Dim tfp As New List(Of OBVEVO.DataExchange.DataTransferProcedureInfoShort)
+        Dim res As New OBVEVO.DataExchange.DataTransferProcedureInfoShort
         res.AllowCTB = False
         res.AllowSendKmToDatamart = False
         res.AllowSendRegistryToDatamart = False
@@ -236,7 +236,7 @@ Public Class SubsidiaryBridge : Implements ISubsidiaryBridge
         res.SendKmForBidding = False
         tfp.Add(res)
 
-        Dim s As New DataTransferSettings()
+        Dim s As New OBVEVO.DataExchange.DataTransferSettings()
         s.Procedures = tfp
         s.AMAVersion = Settings.Instance.PRODUCT_VERSION_FULL.ToString()
         s.ManagerId = WorkspaceState.CurrentManagerId
@@ -266,7 +266,7 @@ Public Class SubsidiaryBridge : Implements ISubsidiaryBridge
         Dim needShowTooltip As Boolean = True ' Always
 
 
-        Dim df As New DataTransferForm.DataTransferForm(s, needShowTooltip)
+        Dim df As New OBVEVO.DataExchange.DataTransferForm.DataTransferForm(s, needShowTooltip)
 
         df.ShowDialog(owner)
     End Sub
