@@ -165,6 +165,37 @@ Public Class RegistryAndEstateTests
         Assert.Equal(1500D, total)
     End Sub
 
+    <Fact>
+    Public Sub FictitiousBankruptcyConclusionWeighsTheCurrentLiquidityOfTheFirstAndLastBalance()
+        Dim documentId = Settings.FICTBANKRUPT
+        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Заключение', 'fb.xslt', 'html', 1, false, false)", documentId)
+        Dim names = {"FICTBANKRUPT.KCURL.BEGIN", "FICTBANKRUPT.KCURL.END", "FICTBANKRUPT.KCURL.CONCLUSION", "FICTBANKRUPT.KCURL.RATE.DESC"}
+        For i As Integer = 0 To names.Length - 1
+            Execute(_database, "INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES (@p0, 1, 'preconstructed', @p0, @p1, true)", names(i), Util.ConvertLongToGuid(900301 + i))
+            Execute(_database, "INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", documentId, Util.ConvertLongToGuid(900301 + i))
+        Next
+        Directory.CreateDirectory(Path.Combine(AppContext.BaseDirectory, "xslt"))
+        File.WriteAllText(Path.Combine(AppContext.BaseDirectory, "xslt", "fb.xslt"),
+            "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""><xsl:template match=""/parameters""><html><body><xsl:copy-of select="".""/></body></html></xsl:template></xsl:stylesheet>", Encoding.UTF8)
+        Dim finanalizId = Guid.NewGuid()
+        Execute(_database, "INSERT INTO Finanaliz (finanaliz_id, manproc_id, active, unit) VALUES (@p0, @p1, true, 'руб.')", finanalizId, _manProcId)
+        ' Quick assets over current obligations: 50 / 100 at the first balance, 300 / 200 at the last.
+        Execute(_database, "INSERT INTO FinanalizDataNb (data_id, finanaliz_id, date_pick, cr90, lease, b1230, b1510) VALUES (@p0, @p1, @p2, '0', '0', 50, 100), (@p3, @p1, @p4, '0', '0', 300, 200)",
+                Guid.NewGuid(), finanalizId, New Date(2023, 1, 1), Guid.NewGuid(), New Date(2024, 1, 1))
+        Execute(_database, "DO $$ DECLARE c text; BEGIN FOR c IN SELECT column_name FROM information_schema.columns WHERE table_name = 'finanalizdatanb' AND data_type IN ('numeric', 'double precision') LOOP " &
+                "EXECUTE format('UPDATE FinanalizDataNb SET %I = 0 WHERE %I IS NULL', c, c); END LOOP; END $$")
+
+        Dim gen As New FBGenerator(_manProcId, _managerId, _procedureId, _deptorId, finanalizId)
+        gen.PrepareParameters(documentId)
+        Dim xml As String = Nothing
+        gen.OutputBuffer(xml)
+
+        Assert.Contains("KCURL.BEGIN""><![CDATA[" & 0.5.ToString() & "]]>", xml)
+        Assert.Contains("KCURL.END""><![CDATA[" & 1.5.ToString() & "]]>", xml)
+        Assert.Contains("KCURL.CONCLUSION""><![CDATA[достаточности]]>", xml)
+        Assert.Contains("KCURL.RATE.DESC""><![CDATA[роста]]>", xml)
+    End Sub
+
     Private Shared Function Attr(element As CS.ReportLib.Element, name As String) As Object
         Return element.GetAttributes().Cast(Of CS.ReportLib.IAttribute)().First(Function(a) a.Name = name).Value
     End Function
