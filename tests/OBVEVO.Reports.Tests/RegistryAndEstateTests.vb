@@ -196,6 +196,34 @@ Public Class RegistryAndEstateTests
         Assert.Contains("KCURL.RATE.DESC""><![CDATA[роста]]>", xml)
     End Sub
 
+    <Fact>
+    Public Sub ExternalManagementPlanChargesTheRefinancingRateOnTheThirdQueueForThirteenMonths()
+        Dim documentId = Settings.VUPLAN
+        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'План', 'vu.xslt', 'html', 1, false, false)", documentId)
+        Execute(_database, "INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES ('Проценты', 1, 'preconstructed', 'VUPLAN.PENALTIES', @p0, true)", Util.ConvertLongToGuid(900321))
+        Execute(_database, "INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", documentId, Util.ConvertLongToGuid(900321))
+        Directory.CreateDirectory(Path.Combine(AppContext.BaseDirectory, "xslt"))
+        File.WriteAllText(Path.Combine(AppContext.BaseDirectory, "xslt", "vu.xslt"),
+            "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""><xsl:template match=""/parameters""><html><body><xsl:copy-of select="".""/></body></html></xsl:template></xsl:stylesheet>", Encoding.UTF8)
+        Dim finanalizId = Guid.NewGuid()
+        Execute(_database, "INSERT INTO Finanaliz (finanaliz_id, manproc_id, active, unit, refinancing_rate) VALUES (@p0, @p1, true, 'руб.', 0.08)", finanalizId, _manProcId)
+        Execute(_database, "INSERT INTO FinanalizDataNb (data_id, finanaliz_id, date_pick) VALUES (@p0, @p1, @p2)", Guid.NewGuid(), finanalizId, New Date(2024, 1, 1))
+        Dim registryId = Guid.NewGuid()
+        Dim claimId = Guid.NewGuid()
+        Execute(_database, "INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p1, @p2, 'ПАО Банк', 3, 4, 2, @p3)",
+                registryId, _manProcId, _creditorId, _claimDate)
+        Execute(_database, "INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim, claim_sum, date_in, claim_date, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, 'Поставка', 100000, @p4, @p4, true, 1)",
+                claimId, registryId, _manProcId, _creditorId, _claimDate)
+
+        Dim gen As New VUGenerator(_manProcId, _managerId, _procedureId, _deptorId, finanalizId)
+        gen.PrepareParameters(documentId)
+        Dim xml As String = Nothing
+        gen.OutputBuffer(xml)
+
+        ' The procedure starts on 1 January: 29 days of the first month (644.44), then 12 months of 30 days (666.67 each).
+        Assert.Contains("составит " & 8644.48.ToString(".00") & " рублей", xml)
+    End Sub
+
     Private Shared Function Attr(element As CS.ReportLib.Element, name As String) As Object
         Return element.GetAttributes().Cast(Of CS.ReportLib.IAttribute)().First(Function(a) a.Name = name).Value
     End Function
