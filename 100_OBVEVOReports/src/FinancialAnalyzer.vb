@@ -26,14 +26,14 @@ Public Class FinancialAnalyzer
     'Первое состояние
     Friend Function GetStartValue(ByVal field As String) As Double
         ' Returns 0 when there are no states.
-        Return If(fStates.Count > 0, Math.Round(CType(fStates(0), FinancialState).GetValue(field), 2), 0.0R)
+        Return If(fStates.Count > 0, Math.Round(CType(fStates(0), FinancialState).GetParameter(field), 2), 0.0R)
     End Function
 
     'Последнее состояние
     Friend Function GetEndValue(ByVal field As String) As Double
         Dim cCount As Integer = fStates.Count
 
-        Return If(cCount > 0, Math.Round(CType(fStates(cCount - 1), FinancialState).GetValue(field), 2), 0.0R)
+        Return If(cCount > 0, Math.Round(CType(fStates(cCount - 1), FinancialState).GetParameter(field), 2), 0.0R)
     End Function
 
     ''' <summary>
@@ -42,7 +42,7 @@ Public Class FinancialAnalyzer
     Friend Function GetTotalForState(ByVal field As String) As Double
         Dim Result As Double = 0.0R
         For Each ds As FinancialState In fStates
-            Result += ds.GetValue(field)
+            Result += ds.GetParameter(field)
         Next
         Result = Math.Round(Result, 2)
         Return Result
@@ -53,7 +53,7 @@ Public Class FinancialAnalyzer
         ' it returns 0.
         Dim Result As Double = 0.0R
         For Each ds As FinancialState In fStates
-            Result = Math.Max(ds.GetValue(field), Result)
+            Result = Math.Max(ds.GetParameter(field), Result)
         Next
         Result = Math.Round(Result, 2)
         Return Result
@@ -100,7 +100,7 @@ Public Class FinancialAnalyzer
     Friend Function GetTotalCurvePoints(ByVal field As String) As DateValueSeries
         Dim cPoints As New DateValueSeries
         For Each ds As FinancialState In fStates
-            cPoints.Add(ds.AtDate, ds.GetValue(field))
+            cPoints.Add(ds.AtDate, ds.GetParameter(field))
         Next
         Return cPoints
     End Function
@@ -135,7 +135,7 @@ Public Class FinancialAnalyzer
 
         Dim RegTotArgs As New Data.RegistryTotalsArgs(ManProcID, Nothing)
         Dim RegTotCalc As New Data.RegistryTotalsCalculator(RegTotArgs)
-        Dim providers As List(Of NameDeclension.Core.IContactNameDeclinedProvider) = NameDeclension.Core.DataAccess.ADO.ContactNameDeclinedProvider.GetListByManagerProcedure(Data.DB.g_Connection, ManProcID)
+        Dim providers As List(Of Global.Reports.Outcome) = Global.Reports.Outcome.GetListByManagerProcedure(Data.DB.g_Connection, ManProcID)
 
         TotalDebt += GetLineValue(RegTotArgs, 1, 0, _EndRegistryDate, providers)
         TotalDebt += GetLineValue(RegTotArgs, 2, 0, _EndRegistryDate, providers)
@@ -184,15 +184,15 @@ Public Class FinancialAnalyzer
     End Function
 
     Private Shared Function GetLineValue(ByVal args As Data.RegistryTotalsArgs, ByVal RegistryClaimPart As Byte, ByVal ClaimType As Byte, _
-                                         ByVal ActualDate As Date, ByVal providers As IEnumerable(Of NameDeclension.Core.IContactNameDeclinedProvider)) As Decimal
+                                         ByVal ActualDate As Date, ByVal providers As IEnumerable(Of Global.Reports.Outcome)) As Decimal
         ' Only root claims count, and the reducing sum is subtracted from their total.
         Dim requirments As IEnumerable(Of Data.CreditorRegistryDS.CreditorClaimRow) = _
             Data.RegistryFacade.GetRootClaims( _
-                Global.Claims.GetClaimsBy( _
+                Global.Reports.RegistryReport.GetCreditorClaimList( _
                     args, RegistryClaimPart, Data.BO.CreditorClaimBO.ConvertClaimPart(RegistryClaimPart, ClaimType), ActualDate, False _
                 ))
-        Dim totalSum As Decimal = Global.Claims.GetClaimsTotalSum(requirments)
-        Dim reductionSum As Double = Global.Claims.GetReducingSum(args, RegistryClaimPart, ClaimType, ActualDate, requirments, providers)
+        Dim totalSum As Decimal = Global.Reports.RegistryReport.TotalClaimSum(requirments)
+        Dim reductionSum As Double = Global.Reports.RegistryReport.TotalSumPaid(args, RegistryClaimPart, ClaimType, ActualDate, requirments, providers)
         Return CDec(totalSum - reductionSum)
     End Function
 
@@ -200,7 +200,7 @@ Public Class FinancialAnalyzer
                                    ByVal type As Byte, ByVal claimPartId As Byte, _
                                    ByVal claimType As Byte, ByVal total As Double, _
                                    ByVal TotalWithPenalties As Double, ByVal RowText As String, _
-                                   ByVal providers As IEnumerable(Of NameDeclension.Core.IContactNameDeclinedProvider), _
+                                   ByVal providers As IEnumerable(Of Global.Reports.Outcome), _
                                    Optional ByVal addPenalties As Boolean = False)
         Dim ds As New Data.CreditorRegistryDS
         Data.BO.CreditorClaimBO.GetListByDate(ManProcID, type, _EndRegistryDate, claimPartId, claimType, ds)
@@ -240,12 +240,12 @@ Public Class FinancialAnalyzer
                 End If
 
                 ' The row amount is the claim sum less what was paid up to the registry date.
-                Dim debitorDirty As Double = pritem.claim_sum - Global.Claims.GetSentSumPrev(pritem.claim_id, _EndRegistryDate, providers)
+                Dim debitorDirty As Double = pritem.claim_sum - Global.Reports.RegistryReport.GetClaimSumPaid(pritem.claim_id, _EndRegistryDate, providers)
 
                 If addPenalties Then
-                    Global.CreditorComposition.addTF35Row(sb, temp, debitorDirty, 0, TotalWithPenalties, True)
+                    FAHelper.AddStringSmart(sb, temp, debitorDirty, 0, TotalWithPenalties, True)
                 Else
-                    Global.CreditorComposition.addTF35Row(sb, temp, debitorDirty, total, TotalWithPenalties, False)
+                    FAHelper.AddStringSmart(sb, temp, debitorDirty, total, TotalWithPenalties, False)
                 End If
 
             Next
@@ -263,10 +263,10 @@ Public Class FinancialAnalyzer
             For Index As Integer = 0 To fStates.Count - 2
                 Dim ds As FinancialState = DirectCast(fStates.Item(Index), FinancialState)
                 If ds.AtDate.DayOfYear = 1 Then
-                    Result += Math.Round(ds.GetValue(field), 2)
+                    Result += Math.Round(ds.GetParameter(field), 2)
                 End If
             Next Index
         End If
-        Return If(fStates.Count > 0, Result + Math.Round(DirectCast(fStates.Item(fStates.Count - 1), FinancialState).GetValue(field), 2), Result)
+        Return If(fStates.Count > 0, Result + Math.Round(DirectCast(fStates.Item(fStates.Count - 1), FinancialState).GetParameter(field), 2), Result)
     End Function
 End Class
