@@ -9,7 +9,7 @@ using System.Data;
 
 namespace GARTARO.CreditorMeetings.Core
 {
-    public class CreditorRepresentativeController : ICreditorRepresentativeController
+    public partial class CreditorRepresentativeController : ICreditorRepresentativeController
     {
         private static readonly ILog _log = LogManager.GetLogger(typeof(CreditorRepresentativeController));
 

@@ -213,7 +213,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Sub ShowCreditorsForm()
-            Dim wf As New WorkerFace(Me.AMAState.DebtorID, Me.AMAState.ManProcId)
+            Dim wf As New Dismissal.WorkerListForm(Me.AMAState.DebtorID, Me.AMAState.ManProcId)
             wf.ShowDialog()
         End Sub
 

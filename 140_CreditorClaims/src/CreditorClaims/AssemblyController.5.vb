@@ -218,9 +218,9 @@ Partial Public Class AssemblyController
         Dim dr As DialogResult = lookupForm.ShowDialog()
         If dr = DialogResult.OK Then
             Dim cont_row = lookupForm.MyState.SelectRows(True).Cast(Of ContactDS.ContactRow)()
-            ' Every chosen contact becomes an initiator of type ArbitrationManager, and its full
+            ' Every chosen contact becomes an initiator of type Manager (the arbitration manager), and its full
             ' address is stored in ShortName.
-            result = JsonConvert.SerializeObject(cont_row.[Select](Function(x) New OBVEVO.Domain.CreditorMeetings.Initiator.MeetingInitiator With {.Id = x.contact_id, .InitiatorType = InitiatorType.ArbitrationManager, .Name = x.name, .ShortName = x.full_address}).ToArray())
+            result = JsonConvert.SerializeObject(cont_row.[Select](Function(x) New OBVEVO.Domain.CreditorMeetings.Initiator.MeetingInitiator With {.Id = x.contact_id.ToString(), .InitiatorType = InitiatorType.Manager, .FullName = x.name, .ShortName = x.fulladdress}).ToArray())
         Else
             ' On cancel this returns an empty string rather than "[]". The page must treat an
             ' empty string as "nothing chosen".
