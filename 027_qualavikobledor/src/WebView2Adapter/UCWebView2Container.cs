@@ -490,7 +490,7 @@ namespace GARTARO.WebView2Adapter
         /// Выполняется пользовательская функция JavaScript для корректной обработки события завершения COMmand объекта
         /// </summary>
         /// <param name="resultObj">Данные, отправленные в функцию в формате js-объекта.</param>
-        public async void InvokeExternalObjectSuccess(Guid id, object resultObj)
+        public async void InvokeExternalObjectSuccess(object id, object resultObj)
         {
             // The guid and result object are turned into a JavaScript argument list, so the page
             // receives the call as success(id, result) on window.externalObj.
@@ -503,7 +503,7 @@ namespace GARTARO.WebView2Adapter
         /// Выполняется пользовательская функция JavaScript для корректной обработки события ошибки COMmand объекта
         /// </summary>
         /// <param name="resultObj">Данные, отправленные в функцию в формате js-объекта.</param>
-        public async void InvokeExternalObjectFail(Guid id, object resultObj)
+        public async void InvokeExternalObjectFail(object id, object resultObj)
         {
             string str = JavascriptCodeHelper.GetArgsString(new object[] { id, resultObj });
             string jsCode = "window.externalObj.fail(" + str + ");";

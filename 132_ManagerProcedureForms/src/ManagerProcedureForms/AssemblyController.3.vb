@@ -55,7 +55,11 @@ Partial Public Class AssemblyController
         Return OBVEVO.Common.Settings.Instance.ASomeContactInPackage
     End Function
 
+    ' The members the page sent with the last SendAssemblyDocument, for AfterFoprmClosedHandler.
+    Private _sentPrintMembersJson As String
+
     Public Sub SendAssemblyDocument(printMembersJson As String, Optional byConfig As Boolean = False)
+        _sentPrintMembersJson = printMembersJson
 
         Dim docGuid As Guid = Nothing
         Dim actionGuid As Guid = Nothing
@@ -210,6 +214,16 @@ Partial Public Class AssemblyController
         Catch ex As System.Exception
             Alert.Error("Не найден шаблон документа", ex, Nothing)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The document form's completion callback: the members sent with the document become its
+    ''' meeting participants ("uchsobr"), group by group, as 140's SortParticipantGroups does.
+    ''' </summary>
+    Private Sub AfterFoprmClosedHandler(form As ActionEditForm)
+        Dim members = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PrintMemberInfo())(_sentPrintMembersJson)
+        Dim ids As List(Of Guid) = members.GroupBy(Function(x) x.TypeName).SelectMany(Function(g) g.Select(Function(x) x.Id)).ToList()
+        form.ShowIdListDialog("uchsobr", ids, 0)
     End Sub
 
     Public Function CurrentFilesPath() As String

@@ -216,6 +216,17 @@ Namespace ManagerProcedureForms
         End Sub
 
         ''' <summary>
+        ''' Hands the members chosen on the page to the document form as its meeting participants
+        ''' ("uchsobr"), group by group in the order the page sent them, as BuildMeetingParticipants
+        ''' collects them.
+        ''' </summary>
+        Private Sub SortParticipantGroups(form As ActionDocumentForm, printMembersJson As String)
+            Dim members = JsonConvert.DeserializeObject(Of PrintMemberInfo())(printMembersJson)
+            Dim ids As List(Of Guid) = members.GroupBy(Function(x) x.TypeName).SelectMany(Function(g) g.Select(Function(x) x.Id)).ToList()
+            form.ApplyGuidSelection("uchsobr", ids, 0)
+        End Sub
+
+        ''' <summary>
         ''' An empty or missing path returns String.Empty and creates nothing. If creating the
         ''' folder fails, the exception reaches the caller.
         ''' </summary>

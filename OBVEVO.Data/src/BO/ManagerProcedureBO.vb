@@ -99,11 +99,12 @@ Namespace BO
             Return result
         End Function
 
-        ''' <summary>The procedures whose debtor's name holds the text (as the search page lists them).</summary>
-        Public Shared Function FindByDebtorName(ByVal text As String) As List(Of Object)
+        ''' <summary>The procedures whose debtor's name holds the query's text, of its manager when one is
+        ''' given (as the search page lists them).</summary>
+        Public Shared Function FindByDebtorName(ByVal query As OBVEVO.Domain.Efrsb.CreditorSelectForEfsrb.QueryManagerProcedure) As List(Of Object)
             Dim ds As New ManagerProcedureDS()
-            Adapter(Nothing).FillByDebtorName(ds.ManagerProcedure, If(text, String.Empty).Trim())
-            Return ds.ManagerProcedure.Select(Function(row) CObj(New With {
+            Adapter(Nothing).FillByDebtorName(ds.ManagerProcedure, If(query.QueryText, String.Empty).Trim())
+            Return ds.ManagerProcedure.Where(Function(row) Not query.ManagerId.HasValue OrElse (Not row.Ismanager_idNull() AndAlso row.manager_id = query.ManagerId.Value)).Select(Function(row) CObj(New With {
                 .ManProcId = row.manproc_id,
                 .DebtorName = If(row.Isd_nameNull(), String.Empty, row.d_name),
                 .ProcedureType = If(row.Isp_shortnameNull(), String.Empty, row.p_shortname)})).ToList()
