@@ -95,7 +95,7 @@ Public Class CreditorClaimView
     ''' Each call creates and adds a new panel to pnlBodyBottom.
     ''' </summary>
     Public Sub ShowSummaryPanel(pTotalSum As Double, pConfirmPayedSum As Double, pConfirmPayedPercent As Double, pConfirmNotPayedSum As Double, pConfirmNotPayedPercent As Double, pNotConfirmPayedSum As Double, pNotConfirmPayedPercent As Double, pNotConfirmNotPayedSum As Double, pNotConfirmNotPayedPercent As Double, pPlannedSum As Double)
-        Dim sumPanel As New A6()
+        Dim sumPanel As New ClaimsPanelBottom()
         sumPanel.BackColor = pnlBodyBottom.BackColor
         sumPanel.Dock = DockStyle.Fill
         sumPanel.TotalSum = pTotalSum
@@ -112,9 +112,9 @@ Public Class CreditorClaimView
         ' rewritten with per-queue sums.
         sumPanel.QueueSumsInfo = ViewUtils.GetCopyAllGroupText(Me.ContentViewGrid.Grid.Groups).Trim()
         sumPanel.HintsInfo = GetHintsText()
-        ' Removing before adding keeps exactly one subscription to c11.nrp.
-        RemoveHandler sumPanel.SumCopied, AddressOf c11.nrp
-        AddHandler sumPanel.SumCopied, AddressOf c11.nrp
+        ' Removing before adding keeps exactly one subscription to CreditorClaims.RegistryGridView.SendDatamartStatistic.
+        RemoveHandler sumPanel.SumCopied, AddressOf CreditorClaims.RegistryGridView.SendDatamartStatistic
+        AddHandler sumPanel.SumCopied, AddressOf CreditorClaims.RegistryGridView.SendDatamartStatistic
         pnlBodyBottom.AutoSize = True
         pnlBodyBottom.AutoSizeMode = AutoSizeMode.GrowAndShrink
         Panel2.Margin = New Padding(10, 0, 0, 0)
@@ -249,7 +249,7 @@ Public Class CreditorClaimView
     Private Sub OnGroupingUpdated(ByVal sender As Object, ByVal e As EventArgs)
         ' This is reapplied after every regrouping, as the comparer is set on the grouping column
         ' each time.
-        Me.ContentViewGrid.Grid.Columns(Me.DefaultGroupColumn).DataComparer = New SW
+        Me.ContentViewGrid.Grid.Columns(Me.DefaultGroupColumn).DataComparer = New RegistryGridView.QueueOrderComparer
     End Sub
 
     Private Sub OnChangeRowFont(ByVal pRow As Xceed.Grid.DataRow)

@@ -77,7 +77,7 @@ Public Class MainClaimSelectionForm
             End If
 
             If _showProperties Then
-                Dim propertiesForm As New ClaimPropertiesForm(selectedClaim.claim_id, _selectedClaimId, False, False, True)
+                Dim propertiesForm As New CreditorClaimForm2(selectedClaim.claim_id, _selectedClaimId, False, False, True)
                 propertiesForm.ShowDialog()
             Else
                 Dim editorForm As New CreditorClaimForm(selectedClaim.claim_id, _selectedClaimId, False, False, True, Guid.Empty)

@@ -83,7 +83,7 @@ Partial Public Class RegistryGridView
 
 #Region " Вспомогательные процедуры "
 
-	Protected Shared Sub SendDatamartStatistic()
+	Friend Shared Sub SendDatamartStatistic()
 		CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.important_siobr_menu, Nothing)
 	End Sub
 
