@@ -571,7 +571,7 @@ Public Class PersonalItemPage
     End Function
 
     Public Function GetMortgageeClaims() As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.PersonalItem.IExternalPersonalItem.GetMortgageeClaims
-        Return JsonConvert.SerializeObject(DataUtils.GetCreditorClaimForPersonalItem(AMAState.ManProcId, DeptorBO.IsBuilder(AMAState.DebtorID, Nothing), False))
+        Return JsonConvert.SerializeObject(DataUtils.GetCreditorClaimForPersonalItem(AMAState.ManProcId))
     End Function
 
     Public Function GetCreditorInfo(creditorId As String) As String Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.PersonalItem.IExternalPersonalItem.GetCreditorInfo

@@ -15,6 +15,9 @@ namespace OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization
 
 		Sold = 3,
 
-		OwnedByMortgagee = 4
+		OwnedByMortgagee = 4,
+
+		// r3g: the status whose choice the personal item page reports (PP_dz_operated); its stored number is not in the sources
+		Operated = 5
 	}
 }
