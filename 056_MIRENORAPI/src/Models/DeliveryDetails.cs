@@ -7,7 +7,7 @@ namespace MIRENOR.API.Models;
 /// Metadata of one mail item; the attributes take effect only when run through DataAnnotations
 /// validation.
 /// </summary>
-public class DeliveryDetails
+public partial class DeliveryDetails
 {
     /// <summary>
     /// Имя файла

@@ -27,6 +27,9 @@ Namespace ManagerProcedureForms
 	Partial Public Class AssemblyController
 		Inherits GridViewBase
 
+		' The page's type of the debtor's group of print members (its heirs' group is "наследники").
+		Private Const EnDebtor As String = "должник"
+
 
 		''' <summary>
 		''' When there is no EFRSB demand row, the text is built from the current meeting row
