@@ -26,5 +26,12 @@ namespace GARTARO.Data.CS.BankruptcyEstate.SelectionCollateralProperty
 
         [JsonProperty("itemInfo")]
         public string ItemInfo { get; set; }
+
+        /// <summary>
+        /// True once the selection was changed after loading (the claim form clears it after marking the
+        /// claim's own items).
+        /// </summary>
+        [JsonProperty("wasChange")]
+        public bool wasChange { get; set; }
     }
 }
