@@ -249,7 +249,7 @@ Public Class CreditorClaimView
     Private Sub OnGroupingUpdated(ByVal sender As Object, ByVal e As EventArgs)
         ' This is reapplied after every regrouping, as the comparer is set on the grouping column
         ' each time.
-        Me.ContentViewGrid.Grid.Columns(Me.DefaultGroupColumn).DataComparer = New RegistryGridView.QueueOrderComparer
+        Me.ContentViewGrid.Grid.Columns(Me.DefaultGroupColumn).DataComparer = New CreditorClaims.RegistryGridView.QueueOrderComparer
     End Sub
 
     Private Sub OnChangeRowFont(ByVal pRow As Xceed.Grid.DataRow)
