@@ -339,9 +339,9 @@ Namespace CreditorClaims
                     Dim account_bridge As DebtorAccountBridge = New DebtorAccountBridge
                     Dim fa As New GARTARO.Data.CS.Debtor.Forms.FormDebtorAccount(LicenseManager2.CurrentLicense.license_id, WorkspaceState.MaxSupportDate, account_bridge, DeptorAccountData, AMAState.ManProcId, DeptorId, WorkspaceState.CurrentUser.Id, False, False, False)
                     If fa.ShowDialog = DialogResult.OK Then
-                        Dim newid As GARTARO.Data.CS.Debtor.Model.IDebtorAccountBridge = fa.DebtorBankAccount
+                        Dim newid As GARTARO.Domain.Debtor.BankAccount.DebtorBankAccount = fa.DebtorBankAccount
                         Dim _account As DeptorAccountDS.DeptorAccountRow
-                        _account = DeptorAccountData.DeptorAccount.FirstOrDefault(Function(x) x.id.Equals(newid.Id))
+                        _account = DeptorAccountData.DeptorAccount.FirstOrDefault(Function(x) x.deptor_account_id.ToString().Equals(newid.DebtorBankAccountId))
 
                         ' If a search filter is active, only the search text is cleared here.
                         ' Otherwise the list is reloaded unfiltered so the new account appears.

@@ -434,7 +434,7 @@ Partial Public Class ItemEditForm
         End If
         Dim maxSupportDate As Date = WorkspaceState.MaxSupportDate
         Dim accountBridge As New DebtorAccountBridge()
-        Dim claimPaid As InfoForClaimPaidModel = ExpensesForSecuringCollateralPropertyController.OpenFormExpensesForSecuringCollateralProperty(EstateId, CollateralId, AddressOf GetInfoForClaimPaid, claimProvider, licenseId, maxSupportDate, accountBridge, AMAState.DebtorID, WorkspaceState.CurrentUser.Id, Me)
+        Dim claimPaid As InfoForClaimPaidModel = ExpensesForSecuringCollateralPropertyController.OpenFormExpensesForSecuringCollateralProperty(EstateId, CollateralId, GetInfoForClaimPaid, claimProvider, licenseId, maxSupportDate, accountBridge, AMAState.DebtorID, WorkspaceState.CurrentUser.Id, Me)
         ' A Nothing result leaves the previously stored claim-paid info and link text untouched.
         ' Only a returned model replaces them.
         If claimPaid IsNot Nothing Then
