@@ -1,9 +1,11 @@
 Imports OBVEVO.Data
+Imports OBVEVO.Data.BO
 
 Namespace CreditorClaims
     ''' <summary>
     ''' Holds the contact row ContactEditForm fills its fields from; a new holder takes over the
-    ''' row of the one it is made from. Written from its caller.
+    ''' row of the one it is made from. MatchesPassport tells whether a passport category is the
+    ''' contact's. Written from its caller.
     ''' </summary>
     Public Class ContactFilter
         Public _contact As ContactDS.ContactRow
@@ -11,5 +13,9 @@ Namespace CreditorClaims
         Public Sub New(source As ContactFilter)
             If source IsNot Nothing Then _contact = source._contact
         End Sub
+
+        Public Function MatchesPassport(category As KeyValue) As Boolean
+            Return category.Key = _contact.passport_id
+        End Function
     End Class
 End Namespace

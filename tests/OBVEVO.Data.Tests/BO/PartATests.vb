@@ -281,6 +281,19 @@ Public Class PartATests
         Assert.Equal(claim.claim_id, saved.id_record)
     End Sub
 
+    <Fact>
+    Public Sub ProcedureSearchFindsTheDebtorNameAmongTheProceduresOfTheQueriedManager()
+        Dim first = NewManager("Петров", "Пётр", "Петрович")
+        Dim own = NewProcedure(first, "ООО ""Ромашка""", DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        NewProcedure(first, "ООО ""Лютик""", DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+        NewProcedure(NewManager("Иванов", "Иван", "Иванович"), "АО ""Ромашка""", DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
+
+        Dim query As New OBVEVO.Domain.Efrsb.CreditorSelectForEfsrb.QueryManagerProcedure() With {.QueryText = "ромашка", .ManagerId = first}
+        Assert.Equal({own.manproc_id}, ManagerProcedureBO.FindByDebtorName(query).Select(Function(found) CType(CObj(found).ManProcId, Guid)))
+        query.ManagerId = Nothing
+        Assert.Equal(2, ManagerProcedureBO.FindByDebtorName(query).Count)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         DB.CloseDatabaseConnection()
         Using server As New NpgsqlConnection(ConnectionString("postgres"))
