@@ -4,7 +4,7 @@ using System.Windows.Forms;
 using System.Windows.Forms.Integration;
 using GARTARO.Data.CS.BuildingDeveloper.MassRepayment.ViewModel;
 using GARTARO.Data.CS.BuildingDeveloper.MassRepayment;
-using App.Audit;
+using GARTARO.Data.CS.BuildingDeveloper.MassRepayment.Common;
 using System;
 using System.Collections.Generic;
 
@@ -22,11 +22,11 @@ namespace Accounts
         global::GARTARO.Data.CS.BuildingDeveloper.MassRepayment.MassRepaymentControl wpfUC;
 
         /// <summary>
-        /// Reads back null if the DataContext is not an IDebtorProfile.
+        /// Reads back null if the DataContext is not an IMassRepaymentVM.
         /// </summary>
-        private IDebtorProfile ViewModel
+        private IMassRepaymentVM ViewModel
         {
-            get { return wpfUC.DataContext as IDebtorProfile; }
+            get { return wpfUC.DataContext as IMassRepaymentVM; }
             set { wpfUC.DataContext = value; }
         }
 

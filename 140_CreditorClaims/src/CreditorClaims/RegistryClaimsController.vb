@@ -515,7 +515,7 @@ Public Class RegistryClaimsController
 			' group. For example, 3 single rows plus 2 rows of one group give 4, even if some of
 			' them are later filtered out.
 			Dim RegisterSum As Integer = alone.Count() + mainRow.Count()
-			Dim form = MassRepaymentForm.CreateByClaims(rows.Select(Function(row) row.claim_id), RegisterSum, AMAState.ManProcId, DB.g_Connection)
+			Dim form = Global.Accounts.MassRepaymentForm.CreateByClaims(rows.Select(Function(row) row.claim_id), RegisterSum, AMAState.ManProcId, DB.g_Connection)
 			form.ShowDialog(AMAState.MainForm)
 			DoCommand("Refresh")
 		Else
@@ -525,7 +525,7 @@ Public Class RegistryClaimsController
 
 	Private Sub RepaymentClaimsByBuilding()
 		' Works on the whole procedure and needs no selection.
-		Dim form = MassRepaymentForm.CreateByBuilding(AMAState.ManProcId, DB.g_Connection)
+		Dim form = Global.Accounts.MassRepaymentForm.CreateByBuilding(AMAState.ManProcId, DB.g_Connection)
 		form.ShowDialog(AMAState.MainForm)
 		DoCommand("Refresh")
 	End Sub

@@ -2000,3 +2000,6 @@ ALTER TABLE AccountCategory ADD COLUMN IF NOT EXISTS name_outcome text;
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS is_deposit_actions_finished boolean;
 -- The manager's photo is stored as image bytes (JPEG), as the manager's form writes it and the main window reads it.
 ALTER TABLE Manager ALTER COLUMN foto_image TYPE bytea USING foto_image::bytea;
+
+-- r3g: the previous repayment record a repayment follows (032 CreditorClaimHistoryMapper, BuildingMassRepaymentBO)
+ALTER TABLE CreditorClaimHistory ADD COLUMN IF NOT EXISTS prev_id uuid;

@@ -751,6 +751,9 @@ namespace Interop.Datamart
         РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один = 4403,
         РазделМайПроцедура_Отчеты_передан_АУ = 4404,
         // r3g: the registry summary panel's copy of its sums (RegistryClaimsPanelBottom)
-        DMAMAStat330UC = 9330
+        DMAMAStat330UC = 9330,
+        // r3g: the builder's mass repayment by building object and by chosen claims (032 BuildingMassRepaymentBO)
+        DMDevRegMassRepayByObj = 9331,
+        DMDevRegMassRepayByClaims = 9332
     }
 }

@@ -4963,6 +4963,8 @@ Partial Public Class CreditorRegistryDS
         
         Private columnoutcome_id As System.Data.DataColumn
         
+        Private columnprev_id As System.Data.DataColumn
+        
         Private columnpercent As System.Data.DataColumn
         
         Private columnreg_date As System.Data.DataColumn
@@ -5140,6 +5142,12 @@ Partial Public Class CreditorRegistryDS
             End Get
         End Property
         
+        Public ReadOnly Property prev_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnprev_id
+            End Get
+        End Property
+        
         Public ReadOnly Property percentColumn() As System.Data.DataColumn
             Get
                 Return Me.columnpercent
@@ -5258,6 +5266,7 @@ Partial Public Class CreditorRegistryDS
             Me.columnnote = Me.Columns("note")
             Me.columnnumber_line = Me.Columns("number_line")
             Me.columnoutcome_id = Me.Columns("outcome_id")
+            Me.columnprev_id = Me.Columns("prev_id")
             Me.columnpercent = Me.Columns("percent")
             Me.columnreg_date = Me.Columns("reg_date")
             Me.columnroot_id = Me.Columns("root_id")
@@ -5320,6 +5329,8 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.columnsum_paid)
             Me.columnsum_rest = New System.Data.DataColumn("sum_rest", GetType(Decimal), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsum_rest)
+            Me.columnprev_id = New System.Data.DataColumn("prev_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnprev_id)
             Me.Constraints.Add(New System.Data.UniqueConstraint("CreditorClaimHistory_PK", New System.Data.DataColumn() {Me.columnhist_id}, true))
             Me.columnhist_id.AllowDBNull = false
             Me.columnhist_id.Unique = true
@@ -5663,6 +5674,19 @@ Partial Public Class CreditorRegistryDS
             End Set
         End Property
         
+        Public Property prev_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorClaimHistory.prev_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorClaimHistory.prev_idColumn) = value
+            End Set
+        End Property
+        
         Public Property percent() As Decimal
             Get
                 Try 
@@ -5894,6 +5918,14 @@ Partial Public Class CreditorRegistryDS
         
         Public Sub Setoutcome_idNull()
             Me(Me.tableCreditorClaimHistory.outcome_idColumn) = System.Convert.DBNull
+        End Sub
+        
+        Public Function Isprev_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorClaimHistory.prev_idColumn)
+        End Function
+        
+        Public Sub Setprev_idNull()
+            Me(Me.tableCreditorClaimHistory.prev_idColumn) = System.Convert.DBNull
         End Sub
         
         Public Function IspercentNull() As Boolean

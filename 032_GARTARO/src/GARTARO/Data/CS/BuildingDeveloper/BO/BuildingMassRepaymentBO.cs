@@ -172,7 +172,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.BO
             CreditorClaimHistoryMapper.Map(repayment, creditorClaimHistoryRow);
             creditorClaimHistoryRow.hist_id = Guid.NewGuid();
             creditorClaimHistoryRow.claim_id = claimRow.claim_id;
-            creditorClaimHistoryRow.number_line = numberLine;
+            creditorClaimHistoryRow.number_line = (int)numberLine;
             creditorClaimHistoryRow.sum_paid = claimRow.building_sum;
             creditorClaimHistoryRow.percent = 1;
             creditorClaimHistoryRow.root_id = creditorClaimHistoryRow.hist_id;

@@ -39,7 +39,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.Mapping
             row.hist_id = claimHist.Id;
             row.claim_id = claimHist.ClaimId;
             row.root_id = claimHist.RootId;
-            if (claimHist.Number.HasValue) row.number_line = claimHist.Number.Value;
+            if (claimHist.Number.HasValue) row.number_line = (int)claimHist.Number.Value;
             row.note = claimHist.Note;
             row.comment = claimHist.Comment;
             if (claimHist.DateIn.HasValue) row.date_in = claimHist.DateIn.Value;
