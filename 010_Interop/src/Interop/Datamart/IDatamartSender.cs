@@ -760,6 +760,11 @@ namespace Interop.Datamart
         ClickOpenHelpDebtorPrepareBidding = 8807,
         // r3c: the newspaper publication (032 RegisterKommersantController) and the register's new entry (032 FormRegisterInfo)
         MANUAL_OPERATION_PLACE_AD_IN_KOMMERSANT = 9551,
-        Section320_Registration_Reg = 9552
+        Section320_Registration_Reg = 9552,
+        // r3g: the registry summary panel's copy of its sums (RegistryClaimsPanelBottom)
+        DMAMAStat330UC = 9330,
+        // r3g: the builder's mass repayment by building object and by chosen claims (032 BuildingMassRepaymentBO)
+        DMDevRegMassRepayByObj = 9331,
+        DMDevRegMassRepayByClaims = 9332
     }
 }
