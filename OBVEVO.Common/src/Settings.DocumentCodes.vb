@@ -1,6 +1,5 @@
 ''' <summary>
-''' Codes of the document templates the financial-analysis generators and the registry before the
-''' liquidation quota are built from (a template's code is its number as a Guid, see
+''' Codes of the document templates the financial-analysis generators are built from (a template's code is its number as a Guid, see
 ''' Util.ConvertLongToGuid). The sources give no numbers for these templates: the ones here collide
 ''' with no other template code.
 ''' </summary>
@@ -14,11 +13,5 @@ Partial Public Class Settings
 
     ''' <summary>External management plan.</summary>
     Public Shared ReadOnly VUPLAN As Guid = Util.ConvertLongToGuid(20103)
-
-    ''' <summary>Registry of the claims before the liquidation quota.</summary>
-    Public Shared ReadOnly PRIOR_LIQUIDATION_QUOTA_REGISTRY As Guid = Util.ConvertLongToGuid(20104)
-
-    ''' <summary>Extract from the registry of the claims before the liquidation quota.</summary>
-    Public Shared ReadOnly PRIOR_LIQUIDATION_QUOTA_REGISTRY_EXTRACT As Guid = Util.ConvertLongToGuid(20105)
 
 End Class
