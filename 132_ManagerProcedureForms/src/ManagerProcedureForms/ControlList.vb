@@ -33,7 +33,7 @@ Namespace ManagerProcedureForms
             m_Controller = commandController
             m_section = section
             ' Can be Nothing, in which case CreateItems adds no items.
-            m_Items = SectionCatalog.GetPanelActions(section.Name)
+            m_Items = ToActionNodes(SectionCatalog.GetPanelActions(section.Name))
             m_imageBackground = section.ImageBackground
 
             CreateItems()
@@ -240,6 +240,16 @@ Namespace ManagerProcedureForms
             End If
         End Sub
 
+
+        ''' <summary>
+        ''' The section catalog lists panel commands as MenuItem2, the same node under another name;
+        ''' this copies them, children included, into ActionNode.
+        ''' </summary>
+        Private Shared Function ToActionNodes(ByVal items As MenuItem2()) As ActionNode()
+            If items Is Nothing Then Return Nothing
+            Return Array.ConvertAll(items, Function(i) If(i.Children IsNot Nothing, New ActionNode(ToActionNodes(i.Children)),
+                                                            New ActionNode(i.Command, i.Parameters, CType(i.Access, RegistrationMode))))
+        End Function
 
         ''' <summary>
         ''' Создает подгруппы и элементы меню.

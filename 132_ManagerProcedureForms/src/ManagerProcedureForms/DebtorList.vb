@@ -1,4 +1,4 @@
-Imports OBVEVO.Common.CS.UI.Grids
+﻿Imports OBVEVO.Common.CS.UI.Grids
 Imports Xceed.Grid
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
@@ -68,11 +68,11 @@ Public Class DebtorList
             Dim deptor = DeptorBO.GetByManagerId(WorkspaceState.CurrentManagerId, True)
             If deptor.Deptor.Count < Launcher.Host.MaxDebtors Then
 
-                Dim f As New DebtorLimitDialog(WorkspaceState.CurrentManagerId, deptor.Deptor.Count)
-                ' Returns Nothing when the limit dialog is cancelled. The limit id that is chosen
-                ' goes to the editor.
+                Dim f As New AddDeptorForm(WorkspaceState.CurrentManagerId, deptor.Deptor.Count)
+                ' Returns Nothing when the add dialog is cancelled. The debtor it created goes to
+                ' the editor.
                 If (f.ShowDialog() = DialogResult.OK) Then
-                    Return New DebtorForm(WorkspaceState.CurrentManagerId, f.LimitId, _deptorId)
+                    Return New DebtorForm(WorkspaceState.CurrentManagerId, f._createdDeptorId, _deptorId)
                 End If
 
             Else

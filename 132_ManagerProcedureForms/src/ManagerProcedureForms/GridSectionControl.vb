@@ -554,7 +554,7 @@ Namespace ManagerProcedureForms
                     Exit Sub
                 End If
 
-                ContentViewState.SetPredefinedFilters()
+                ContentViewState.InitializeStoredFilters()
 
                 Dim _allFilters As ArrayList = New ArrayList(ContentViewState.PredefinedFilters)
                 Dim _userFilters As ArrayList = UserFilter.Instance.GetNamedCustomDBFilters(ContentViewState.AMAFilterType.ToString)

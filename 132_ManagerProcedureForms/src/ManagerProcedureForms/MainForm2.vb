@@ -143,6 +143,23 @@ Namespace CreditorClaims
             ManagerPanel.Refresh()
         End Sub
 
+        ''' <summary>Re-reads the section navigation for the selected procedure (after a list refresh or a visibility change).</summary>
+        Public Sub ClearFilter()
+            _navigateFull.RefreshView(_state.ManProcId)
+            _navigateMini.RefreshView(_state.ManProcId)
+        End Sub
+
+        ''' <summary>After the debtor's category changed its meetings' type: the sections and the shown list are read again.</summary>
+        Public Sub RefreshAssemblies()
+            RefreshContent()
+            If _state.ContentView IsNot Nothing Then _state.ContentView.RefreshView()
+        End Sub
+
+        ''' <summary>The message check found changes: the toolbar (with its messages) is refreshed; callable from any thread.</summary>
+        Public Sub I()
+            ManagerPanel.Refresh()
+        End Sub
+
         Public Sub ResetContent()
             pnlRightBottom.Controls.Clear()
             RefreshContent()

@@ -195,7 +195,7 @@ Public Class ExtGridControl
         ' The toolbar is rebuilt after loading so that ToggleButton sees the new group count.
         Me.InitToolbar()
 
-        Me.ContentViewState.ToggleFilter()
+        Me.ContentViewState.ClearSelectedRows()
 
         _optimizationLog.InfoFormat("Конец загрузки интерфейса для {0}", Me.GetType().Name)
     End Sub
@@ -515,7 +515,7 @@ Public Class ExtGridControl
                 Exit Sub
             End If
 
-            Me.ContentViewState.SetPredefinedFilters()
+            Me.ContentViewState.InitializeStoredFilters()
 
             ' Формируем список всех фильтров, т.е по ТЗ и сохраненных пользователем
 

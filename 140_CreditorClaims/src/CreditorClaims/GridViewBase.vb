@@ -506,7 +506,7 @@ Public MustInherit Class GridViewBase : Inherits MainController
         DoCommand(CommandNames2.RefreshCommand)
 
         ContentViewState.ApplyingSettings = False
-        L2()
+        RefreshActionMenu()
     End Sub
 
     Private Sub OnStateChanged()

@@ -102,7 +102,7 @@ Namespace CreditorClaims
 
         Public Shared Sub ResetNavigationPanel(ByVal form As WorkspaceState)
             If TypeOf form Is TemplateState2 Then
-                CType(form, TemplateState2).FormActionTemplate.m_PanelNavigate.ApplyFilter()
+                CType(form, TemplateState2).FormActionTemplate.m_PanelNavigate.RefreshPanel()
             End If
         End Sub
 
@@ -110,7 +110,7 @@ Namespace CreditorClaims
             ' TemplateState2 forms clear the filter on their own navigation panel. Other forms use
             ' the main form's filter.
             If TypeOf form Is TemplateState2 Then
-                CType(form, TemplateState2).FormActionTemplate.m_PanelNavigate.ClearFilter()
+                CType(form, TemplateState2).FormActionTemplate.m_PanelNavigate.ReloadPanel()
             Else
                 form.MainForm.ClearFilter()
             End If
