@@ -25,7 +25,7 @@ Partial Public Class MainController
             Return
         End If
         Me.DoSendStatisticToDatamart(DMStatisticSections.DMS_CommonEmployerList, Nothing)
-        Dim zImportParamForm As New BankImportDialog(AMAState.ManProcId)
+        Dim zImportParamForm As New AccountTransactionImportForm(AMAState.ManProcId)
         If zImportParamForm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
 
             AMAState.MainForm.Cursor = Cursors.WaitCursor
@@ -166,7 +166,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub OpenDebtorCard()
-        Dim card As New Global.B.DebtorCardForm(AMAState.DebtorID, AMAState.ManProcId)
+        Dim card As New DebtorCardsForm(AMAState.DebtorID, AMAState.ProcedureID, AMAState.ManProcId)
         card.ShowDialog(AMAState.MainForm)
     End Sub
 
@@ -174,7 +174,7 @@ Partial Public Class MainController
         Dim bridge As New SubsidiaryBridge
         Using form As New GARTARO.Subsidiary.Forms.FormSubsidiaryMain(
             DB.g_Connection, AMAState.ManProcId, bridge,
-            GARTARO.Subsidiary.Forms.Models.SubsidiaryTabs.InsuranceDeposits)
+            GARTARO.Subsidiary.Forms.Models.SubsidiaryTabs.ControlPerson)
             form.ShowDialog(AMAState.MainForm)
         End Using
     End Sub
@@ -212,7 +212,7 @@ Partial Public Class MainController
                 End Try
             End Using
         Else
-            Dim cad As New UserPermissionDialog
+            Dim cad As New UserListForm
             cad.ShowDialog(AMAState.MainForm)
         End If
         'Обновляем всё
@@ -485,7 +485,7 @@ Partial Public Class MainController
             Return
 
         End If
-        Dim frm As New UserProfileForm(CreditorClaims.WorkspaceState.CurrentUser.Id, True)
+        Dim frm As New UserPropertiesForm(CreditorClaims.WorkspaceState.CurrentUser.Id, True)
         frm.ShowDialog(AMAState.MainForm)
     End Sub
 
@@ -499,7 +499,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub OpenInfoDialog()
-        Dim info As New InfoDialog()
+        Dim info As New LookupsForm()
         info.ShowDialog(AMAState.MainForm)
     End Sub
 

@@ -87,7 +87,7 @@ Partial Public Class MainController
                 Return
             End If
         End If
-        Dim formImport = New KmImportDialog(AMAState.ManProcId)
+        Dim formImport = New ImportAssetsForm(AMAState.ManProcId)
         If formImport.ShowDialog(AMAState.View) <> DialogResult.Cancel Then
 
             Dim fileName As String = formImport.SelectFileName
@@ -522,7 +522,7 @@ Partial Public Class MainController
     End Sub
 
     Public Sub ShowReferenceDialog()
-        Dim formReference = New ReferenceDialog()
+        Dim formReference = New ActionLogForm()
         formReference.ShowDialog()
     End Sub
 
@@ -534,7 +534,7 @@ Partial Public Class MainController
             ' The view is refreshed only when the form returns OK.
             If formMailOut.ShowDialog(AMAState.MainForm) = DialogResult.OK Then
                 Instance.DoCommand("Refresh")
-                MailInController.A(AMAState.ManProcId)
+                MailInController.SendDocumentsArchive(AMAState.ManProcId)
             End If
         End If
     End Sub
