@@ -615,7 +615,7 @@ Partial Public Class MainController
         End If
         Dim isExpired As Boolean = (CreditorClaims.WorkspaceState.MaxSupportDate >= DateTime.Now)
         Dim manProcID As Guid = AMAState.ManProcId
-        Dim formBankruptcyPetitionPhysical As New FormBankruptcyPetitionPhysical(manProcID, AddressOf PrintPetition.PrintPetition, AddressOf PrintPetition.OpenDocument, isExpired, AddressOf View.CallSupportPage, BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
+        Dim formBankruptcyPetitionPhysical As New FormBankruptcyPetitionPhysical(manProcID, Function(fileName) OBVEVO.Reports.BO.ComBO.HtmlToWord(fileName), Sub(fileName) OBVEVO.Reports.BO.ComBO.OpenWordDocument(fileName), isExpired, AddressOf AMAState.MainForm.CallSupportPage, BO.DeptorBO.NeedUseNewMethod(Launcher.Host.ContractNumber))
 
         ' The statistic is sent before the dialog opens, so it is counted even when the user
         ' cancels.

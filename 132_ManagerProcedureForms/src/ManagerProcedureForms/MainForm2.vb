@@ -155,6 +155,13 @@ Namespace CreditorClaims
             If _state.ContentView IsNot Nothing Then _state.ContentView.RefreshView()
         End Sub
 
+        ''' <summary>A form that needs active support (the bankruptcy petition) calls this: the support activation form opens over it.</summary>
+        Public Sub CallSupportPage(ByVal sender As Form)
+            Using form As New SupportActivationForm()
+                form.ShowDialog(sender)
+            End Using
+        End Sub
+
         ''' <summary>The message check found changes: the toolbar (with its messages) is refreshed; callable from any thread.</summary>
         Public Sub I()
             ManagerPanel.Refresh()

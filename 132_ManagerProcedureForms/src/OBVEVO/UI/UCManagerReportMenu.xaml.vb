@@ -331,7 +331,7 @@ Partial Public Class UCManagerReportMenu
         Dim externalManagement As Boolean = managerProcedureType.Equals(DBCommon.ManagerProcedureType.ExternalManagement) _
                                             OrElse managerProcedureType.Equals(DBCommon.ManagerProcedureType.ExternalManagementNew)
 
-        Using dialog As New MailOutDialog(CurrentState.ManProcId, WorkspaceState.CurrentUser.Id, externalManagement)
+        Using dialog As New FinReportDocGenForm(CurrentState.ManProcId, WorkspaceState.CurrentUser.Id, externalManagement)
             If dialog.ShowDialog(CurrentState.MainForm) = DialogResult.OK Then
                 ' The main view is refreshed only when the dialog is confirmed and a mail-out was
                 ' added.
@@ -412,7 +412,7 @@ Partial Public Class UCManagerReportMenu
             Return
         End Try
 
-        Dim frmTable = New CreditorRegistryForm(CurrentState.ManProcId, WorkspaceState.CurrentManagerId, CurrentState.ProcedureID, CurrentState.DebtorID, WorkspaceState.CurrentUser.Id)
+        Dim frmTable = New RegistryParamsForm(CurrentState.ManProcId, WorkspaceState.CurrentManagerId, CurrentState.ProcedureID, CurrentState.DebtorID, WorkspaceState.CurrentUser.Id)
         Dim dr = frmTable.ShowDialog(CurrentState.MainForm)
 
     End Sub
