@@ -123,7 +123,7 @@ namespace GARTARO.Data.CS.RegisterInfo.Forms
             {
                 mailId = Guid.Empty;
                 DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, manProcId,
-                    DMStatisticSections.Section320_Registration_Reg);
+                    DMStatisticSections.CreateMailInFromFormRegisterInfo);
             }
 
             // Returns null when the user cancels, which leaves regModel null and serializes as
