@@ -1,6 +1,6 @@
 // Stand-in for 1C:Enterprise 7.7, a host program that is not on this machine, in the part of its OLE
 // automation server ("V1CEnterprise.Application") that the callers use: catalogs (Справочник.X),
-// enumerations, their metadata, the chart of accounts and the bookkeeping totals (BookkeepingTotals),
+// enumerations, their metadata, the chart of accounts, the operations over the entries (Operation) and the bookkeeping totals (BookkeepingTotals),
 // which it computes from the base's entries. An infobase is a folder; the stand-in keeps its data in
 // the folder's file 1Cv7.xml (see InfoBase). Like 1C, it takes the base from the /D key of the
 // command line, or else from the bases registered under HKCU\Software\1C\1Cv7\7.7\Titles (the first).
@@ -55,6 +55,8 @@ namespace V1CEnterprise
         {
             if (kind == "BookkeepingTotals" || kind == "БухгалтерскиеИтоги")
                 return new BookkeepingTotals(Base);
+            if (kind == "Operation" || kind == "Операция")
+                return new Operation(Base);
             if (kind.StartsWith("Справочник.", StringComparison.Ordinal))
                 return new Reference(Base.Catalog(kind.Substring("Справочник.".Length)), null);
             throw new COMException("Неизвестный тип объекта: " + kind);

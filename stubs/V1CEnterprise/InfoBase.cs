@@ -98,7 +98,8 @@ namespace V1CEnterprise
                     Date = Date(Attr(e, "date")), Debit = Attr(e, "debit"), Credit = Attr(e, "credit"),
                     DebitSubconto = Attr(e, "debitSubconto"), CreditSubconto = Attr(e, "creditSubconto"),
                     Sum = Number(Attr(e, "sum")), Amount = Number(Attr(e, "amount")),
-                    Currency = Attr(e, "currency"), CurrencySum = Number(Attr(e, "currencySum"))
+                    Currency = Attr(e, "currency"), CurrencySum = Number(Attr(e, "currencySum")),
+                    Description = Attr(e, "description")
                 });
             return b;
         }
@@ -169,7 +170,7 @@ namespace V1CEnterprise
     internal class EntryData
     {
         public DateTime Date;
-        public string Debit, Credit, DebitSubconto, CreditSubconto, Currency;
+        public string Debit, Credit, DebitSubconto, CreditSubconto, Currency, Description;
         public double Sum, Amount, CurrencySum;
     }
 }
