@@ -205,7 +205,7 @@ namespace GARTARO.Data.CS.FedresursMessages.FormsElrolorMessageProperties
                 // record's position in _messages.
                 cells["Index"].Value = (index++).ToString();
                 cells["PublishDate"].Value = message.PublishDate;
-                cells["MessageType"].Value = MessageInfo.ReadableMessageType(message.MessageType);
+                cells["MessageType"].Value = MessageInfo.ResolveMessageType(message.MessageType);
                 cells["efrsb_number"].Value = message.MessageNumber;
             }
             dataGridView.Columns["PublishDate"].DefaultCellStyle.Format = @"dd.MM.yyyy";
