@@ -78,7 +78,7 @@ namespace App.DataExchange
                 // Открытие Excel-документа и получение с него данных
 
 
-                PagedResult<ImportedDepositInfoRow> page = fileReader.readFile(_filePath, offset, limit);
+                PagedResult<ImportedDepositInfoRow> page = fileReader.ReadDepositRows(_filePath, offset, limit);
                 // The total comes from the first page only and is used in every "row N of total"
                 // prefix.
                 totalCount = page.TotalCount;
@@ -156,7 +156,7 @@ namespace App.DataExchange
                         break;
 
                     offset += limit;
-                    page = fileReader.readFile(_filePath, offset, limit);
+                    page = fileReader.ReadDepositRows(_filePath, offset, limit);
                 }
             }
             catch (Exception ex)

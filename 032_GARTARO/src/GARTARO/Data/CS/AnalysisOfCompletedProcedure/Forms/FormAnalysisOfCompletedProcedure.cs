@@ -1,5 +1,4 @@
 using GARTARO.Common.CS;
-using GARTARO.Data.BO;
 using GARTARO.Data.CS.AnalysisOfCompletedProcedure.Model;
 using GARTARO.WebView2Adapter;
 using GARTARO.WebView2Adapter.Messages.ConsoleMessages;
@@ -13,7 +12,6 @@ using OBVEVO.Common;
 using OBVEVO.Common.CS;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.CS.AnalysisOfCompletedProcedure.BO;
 using OBVEVO.Domain.Manager;
 using OBVEVO.Domain.ManagerProcedure;
 using OBVEVO.WebForms.Helpers;
@@ -67,7 +65,7 @@ namespace GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
         /// <summary>
         /// Ссылка на мост между глтбалми js переменными и объектами
         /// </summary>
-        private DepositService m_bridgeJS;
+        private ProcedureDepositCache m_bridgeJS;
 
         /// <summary>
         /// Константа названия html файла с главным шаблоном
@@ -105,9 +103,9 @@ namespace GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
             // In enterprise mode the service gets null instead of the manager id, so its queries
             // are not narrowed to one manager; otherwise they use the given managerId.
             if (isEnterprise)
-                m_bridgeJS = new DepositService(depositBridge.Connection, null);
+                m_bridgeJS = new ProcedureDepositCache(depositBridge.Connection, null);
             else
-                m_bridgeJS = new DepositService(depositBridge.Connection, managerId);
+                m_bridgeJS = new ProcedureDepositCache(depositBridge.Connection, managerId);
         }
         #endregion
 
@@ -275,7 +273,7 @@ namespace GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
                 // answered through the fail callback rather than thrown back to the page.
                 ProceduresDepositQuery query = JsonConvert.DeserializeObject<ProceduresDepositQuery>(queryJson);
 
-                var source = m_bridgeJS.GetProceduresOnDeposit(query);
+                var source = m_bridgeJS.GetDeposits(query);
 
                 var json = JsonConvert.SerializeObject(source);
                 var script = JavascriptCodeHelper.GetJavascriptCode("window.externalObj.success", requestId.ToString(), json);
@@ -381,7 +379,7 @@ namespace GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
                 // The ids arrive as a JSON array of Guid strings; an entry that is not a Guid
                 // fails deserialization and the page receives fail.
                 List<Guid> manProcIdList = JsonConvert.DeserializeObject<List<Guid>>(manProcIdArrayJson);
-                m_bridgeJS.SetIsReceivedToTrue(manProcIdList);
+                m_bridgeJS.MarkAsReceived(manProcIdList);
 
                 var script = JavascriptCodeHelper.GetJavascriptCode("window.externalObj.success", requestId.ToString(), true);
                 this.webViewContainer.InvokeScript(script);
@@ -643,7 +641,7 @@ namespace GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
                 if (isSaveToDb)
                 {
                     //Отправка статистики для DataMart для импорта депозитов по процедуре.
-                    SendStatisticDependsOnSection(DMStatisticSections.StartImportSaveMode);
+                    SendStatisticDependsOnSection(DMStatisticSections.StartImportDepositWithSaveDb);
                 }
 
                 // The page hands back the escaped path produced by SelectFileForImportDeposites,
@@ -659,7 +657,7 @@ namespace GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
 
                     // The progress dialog drives the importer; DialogResult.OK is read as a
                     // successful import and anything else as false.
-                    using (var progresWorker = new MassPaymentDao(depositeParser))
+                    using (var progresWorker = new ImportProgressForm(depositeParser))
                     {
                         bool res = progresWorker.ShowDialog(this) == DialogResult.OK;
                         return res;
@@ -669,7 +667,7 @@ namespace GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
                 // succeeded; the preview pass does not touch it.
                 if (isSaveToDb && dialogResult)
                 {
-                    m_bridgeJS.UpdateLastManProcTable();
+                    m_bridgeJS.Reset();
                 }
                 string script = JavascriptCodeHelper.GetJavascriptCode("window.externalObj.success", requestId.ToString(), dialogResult);
                 this.webViewContainer.InvokeScript(script);
@@ -803,7 +801,7 @@ namespace GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
                 {
                     // Any exception from the validator means the file cannot be opened, and the
                     // dialog stays open with the reason shown.
-                    openExcelFunc.IsOpenExcelFile(fileNamesDlg.FileName);
+                    openExcelFunc.VerifyWorkbookPath(fileNamesDlg.FileName);
                 }
                 catch (Exception ex)
                 {
