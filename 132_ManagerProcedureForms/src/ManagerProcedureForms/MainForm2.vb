@@ -124,8 +124,12 @@ Namespace CreditorClaims
             _navigationHost.Width = If(value, 220, 48)
         End Sub
 
+        ''' <summary>
+        ''' MenuDialogHelpers calls this after a procedure switch, a section load and a change of the
+        ''' sections' visibility: the navigation is read again (as UiCommandHelper's ClearFilter does).
+        ''' </summary>
         Public Sub ToggleNavigationPanel()
-            SetBusy(_navigationHost.Child IsNot _navigateFull)
+            ClearFilter()
         End Sub
 
         Public Sub RefreshToolbar()
