@@ -124,8 +124,12 @@ Namespace CreditorClaims
             _navigationHost.Width = If(value, 220, 48)
         End Sub
 
+        ''' <summary>
+        ''' MenuDialogHelpers calls this after a procedure switch, a section load and a change of the
+        ''' sections' visibility: the navigation is read again (as UiCommandHelper's ClearFilter does).
+        ''' </summary>
         Public Sub ToggleNavigationPanel()
-            SetBusy(_navigationHost.Child IsNot _navigateFull)
+            ClearFilter()
         End Sub
 
         Public Sub RefreshToolbar()
@@ -140,6 +144,30 @@ Namespace CreditorClaims
         Public Sub RefreshContent()
             _navigateFull.RefreshView(_state.ManProcId)
             _navigateMini.RefreshView(_state.ManProcId)
+            ManagerPanel.Refresh()
+        End Sub
+
+        ''' <summary>Re-reads the section navigation for the selected procedure (after a list refresh or a visibility change).</summary>
+        Public Sub ClearFilter()
+            _navigateFull.RefreshView(_state.ManProcId)
+            _navigateMini.RefreshView(_state.ManProcId)
+        End Sub
+
+        ''' <summary>After the debtor's category changed its meetings' type: the sections and the shown list are read again.</summary>
+        Public Sub RefreshAssemblies()
+            RefreshContent()
+            If _state.ContentView IsNot Nothing Then _state.ContentView.RefreshView()
+        End Sub
+
+        ''' <summary>A form that needs active support (the bankruptcy petition) calls this: the support activation form opens over it.</summary>
+        Public Sub CallSupportPage(ByVal sender As Form)
+            Using form As New SupportActivationForm()
+                form.ShowDialog(sender)
+            End Using
+        End Sub
+
+        ''' <summary>The message check found changes: the toolbar (with its messages) is refreshed; callable from any thread.</summary>
+        Public Sub I()
             ManagerPanel.Refresh()
         End Sub
 
