@@ -1,39 +1,63 @@
 using GARTARO.Data.CS.BuildingDeveloper.MassRepayment.Common;
 using GARTARO.Data.CS.BuildingDeveloper.Model;
+using OBVEVO.Common;
 using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Linq;
 using System.Windows.Forms;
 
+
 namespace GARTARO.Data.CS.BuildingDeveloper.MassRepayment.ViewModel
 {
     /// <summary>
-    /// Mass repayment of the claims chosen in the register (one record per claim, or per group of
-    /// co-creditors): the register date, the payment date and the requisites go into each record,
-    /// then the window closes. Written from its callers and 110's decompiled copy.
+    /// Repayment of claims chosen beforehand; the counts and texts are fixed when the view model is
+    /// built.
     /// </summary>
     public class MassRepaymentByClaimsVM : BaseMassRepaymentVM
     {
-        private readonly List<Guid> _claimIds;
+        private readonly IEnumerable<Guid> _claimIds;
+        private readonly string[] declensionClaimArray = { "требование", "требования", "требований" };
 
-        public MassRepaymentByClaimsVM(Form repaymentForm, IEnumerable<Guid> claimIds, int rowCount, Guid manProcId, IDbConnection conn)
+        /// <summary>
+        /// claimIds holds the claims that can be repaid, while selectedCount is how many the user
+        /// chose, so the two counts can differ.
+        /// </summary>
+        public MassRepaymentByClaimsVM(Form repaymentForm, IEnumerable<Guid> claimIds, int selectedCount, Guid manProcId, IDbConnection conn)
             : base(repaymentForm, manProcId, conn)
         {
-            _claimIds = claimIds.ToList();
-            RowCount = rowCount;
+            _claimIds = claimIds;
+            // claimIds is counted here and enumerated again on repayment.
+            CanRepaymentClaimsCount = _claimIds.Count();
+            SelectedClaimCount = selectedCount;
+            SelectedClaimText = StringUtils.GetNumEnding(SelectedClaimCount, declensionClaimArray);
+            CanRepaymentClaimText = StringUtils.GetNumEnding(CanRepaymentClaimsCount, declensionClaimArray);
         }
 
-        /// <summary>The rows chosen in the register (a group of co-creditors counts once).</summary>
-        public int RowCount { get; private set; }
+        public int SelectedClaimCount { get; private set; }
 
-        public int ClaimCount => _claimIds.Count;
+        public int CanRepaymentClaimsCount { get; private set; }
 
+        public string SelectedClaimText { get; private set; }
+
+        public string CanRepaymentClaimText { get; private set; }
+
+        /// <summary>
+        /// Repays only the claims in claimIds, sends statistics, then closes the window.
+        /// </summary>
         public override void RepaymentClaims()
         {
-            _repaymentBO.CreateBuildingRepaymentsByClaimIds(_claimIds, new CreditorClaimHistory { DateIn = RegisterDate, DatePaid = PaymentDate, Comment = Requisites });
+            var history = new CreditorClaimHistory()
+            {
+                DateIn = _registerDate,
+                DatePaid = _paymentDate,
+                Comment = _requisites,
+            };
+
+            _repaymentBO.CreateBuildingRepaymentsByClaimIds(_claimIds, history);
             _repaymentBO.SendDatamartStatisticsRepaymentByClaims();
-            Commands.CloseWindow.Execute(null);
+
+            base.Commands.CloseWindow.Execute(null);
         }
     }
 }
