@@ -6,29 +6,27 @@ namespace Reporting
     using System.Data;
     using System.Linq;
     using System.Runtime.InteropServices;
-    using AmaCore;
-    using App.Reporting;
     using App.Resources;
-    using CreditorRegistry;
-    using DataAccess;
-    using DataSync;
+    using OBVEVO.Common;
+    using OBVEVO.Data;
+    using OBVEVO.Data.BO;
     using Microsoft.VisualBasic;
     using Microsoft.VisualBasic.CompilerServices;
 
     [ComVisible(true)]
     public class ReportBuilder2
     {
-        private LogFileWriter writer;
+        private WriteLog writer;
         private Guid procedureId;
         private bool hasDefaultDebtor;
-        private CreditorRegistryDataSet dataSet;
+        private CreditorRegistryDS dataSet;
         private ArrayList messages;
         private IEnumerable<string> lines;
         private IEnumerable<RecordRow> records;
-        private List<CreditorRegistryDataSet.CreditorRegistryRow> registryRows;
-        private List<CreditorRegistryDataSet.CreditorRow> creditorRows;
-        private List<CreditorRegistryDataSet.CreditorRow2> secondaryRows;
-        private List<CreditorRegistryDataSet.CreditorAccountRow> accountRows;
+        private List<CreditorRegistryDS.CreditorClaimRow> registryRows;
+        private List<CreditorRegistryDS.CreditorRegistryRow> creditorRows;
+        private List<CreditorRegistryDS.CreditorClaimHistoryRow> secondaryRows;
+        private List<CreditorRegistryDS.CreditorClaimPawnRow> accountRows;
         private List<Label2> labels;
         private string valueText;
         private static log4net.ILog log = log4net.LogManager.GetLogger(typeof(ReportBuilder2));
@@ -38,24 +36,24 @@ namespace Reporting
         /// LoadData replaces the writer, so the path is the one for the last Run only when read
         /// after Run.
         /// </summary>
-        public string GetLogFilePath() => this.writer.GetLogFilePath();
+        public string GetLogFilePath() => this.writer.LogFileName;
         
         public ReportBuilder2(Guid procedureId)
         {
-            this.writer = new LogFileWriter();
+            this.writer = new WriteLog();
             this.procedureId = Guid.Empty;
             this.hasDefaultDebtor = false;
             this.messages = new ArrayList();
-            this.registryRows = new List<CreditorRegistryDataSet.CreditorRegistryRow>();
-            this.creditorRows = new List<CreditorRegistryDataSet.CreditorRow>();
-            this.secondaryRows = new List<CreditorRegistryDataSet.CreditorRow2>();
-            this.accountRows = new List<CreditorRegistryDataSet.CreditorAccountRow>();
+            this.registryRows = new List<CreditorRegistryDS.CreditorClaimRow>();
+            this.creditorRows = new List<CreditorRegistryDS.CreditorRegistryRow>();
+            this.secondaryRows = new List<CreditorRegistryDS.CreditorClaimHistoryRow>();
+            this.accountRows = new List<CreditorRegistryDS.CreditorClaimPawnRow>();
             this.labels = new List<Label2>();
             
             this.procedureId = procedureId;
             // Kinds 10 and 44 are added to the labels, and checked at all, only when the procedure
             // has a default debtor.
-            this.hasDefaultDebtor = DebtorRepository.HasDefaultDebtor(ProcedureService.LoadByIdentifier(procedureId).A[0].B, null);
+            this.hasDefaultDebtor = DeptorBO.IsBuilder(ManagerProcedureBO.GetByManProcId(procedureId).ManagerProcedure[0].deptor_id, null);
         }
         
         /// <summary>
@@ -77,15 +75,17 @@ namespace Reporting
         /// </summary>
         private void LoadData()
         {
-            this.writer = new LogFileWriter();
-            this.dataSet = new CreditorRegistryDataSet();
+            this.writer = new WriteLog();
+            this.dataSet = new CreditorRegistryDS();
             
-            DataSetLoader2.A(this.procedureId, this.dataSet, 0, 0, false, ExportFormat.Csv, null, false, null, true);
-            AmountQueries.LoadWithDeclension(this.procedureId, this.dataSet, 0, 0, false, false, true, null);
-            LedgerRepository.FillInTransaction(this.procedureId, this.dataSet, null);
-            DataGateway.FillByGuidKey(this.procedureId, this.dataSet);
+            CreditorRegistryBO.GetList2(this.procedureId, this.dataSet, 0, 0, false, RegistryFilter.All, null, false, null, true);
+            CreditorClaimBO.GetAllRegistryClaims(this.procedureId, this.dataSet);
+            foreach (var claim in this.dataSet.CreditorClaim)
+                claim._queueString = StringUtils.CreditorQueueName2(claim._queue, claim._part, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative);
+            CreditorClaimHistoryBO.GetList(this.procedureId, this.dataSet, null);
+            CreditorClaimPawnBO.GetList(this.procedureId, this.dataSet);
             
-            using (var enumerator = this.dataSet.A.GetEnumerator())
+            using (var enumerator = this.dataSet.CreditorRegistry.GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
@@ -94,7 +94,7 @@ namespace Reporting
                 }
             }
             
-            using (var enumerator = this.dataSet.a.GetEnumerator())
+            using (var enumerator = this.dataSet.CreditorClaim.GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
@@ -103,7 +103,7 @@ namespace Reporting
                 }
             }
             
-            using (var enumerator = this.dataSet.B.GetEnumerator())
+            using (var enumerator = this.dataSet.CreditorClaimHistory.GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
@@ -112,7 +112,7 @@ namespace Reporting
                 }
             }
             
-            using (var enumerator = this.dataSet.b.GetEnumerator())
+            using (var enumerator = this.dataSet.CreditorClaimPawn.GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
@@ -123,40 +123,40 @@ namespace Reporting
             
             // Labels pair a kind with a level and carry its declined display name. Every per-label
             // check loops over this list, so its order is the order of report lines.
-            this.labels.Add(new Label2(1, 1, TextUtils.DeclineCompoundNumber(1, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(2, 1, TextUtils.DeclineCompoundNumber(2, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(1, 1, StringUtils.CreditorQueueName2(1, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(2, 1, StringUtils.CreditorQueueName2(2, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
             if (this.hasDefaultDebtor)
             {
                 // Kind 10 is declined with the default-debtor flag, which is known true inside
                 // this block.
-                this.labels.Add(new Label2(10, 1, TextUtils.DeclineCompoundNumber(10, 1, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
-                this.labels.Add(new Label2(10, 2, TextUtils.DeclineCompoundNumber(10, 2, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
-                this.labels.Add(new Label2(10, 3, TextUtils.DeclineCompoundNumber(10, 3, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
-                this.labels.Add(new Label2(10, 4, TextUtils.DeclineCompoundNumber(10, 4, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+                this.labels.Add(new Label2(10, 1, StringUtils.CreditorQueueName2(10, 1, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+                this.labels.Add(new Label2(10, 2, StringUtils.CreditorQueueName2(10, 2, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+                this.labels.Add(new Label2(10, 3, StringUtils.CreditorQueueName2(10, 3, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+                this.labels.Add(new Label2(10, 4, StringUtils.CreditorQueueName2(10, 4, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
             }
-            this.labels.Add(new Label2(3, 1, TextUtils.DeclineCompoundNumber(3, 1, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(3, 2, TextUtils.DeclineCompoundNumber(3, 2, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(3, 3, TextUtils.DeclineCompoundNumber(3, 3, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(3, 4, TextUtils.DeclineCompoundNumber(3, 4, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(41, 1, TextUtils.DeclineCompoundNumber(41, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(42, 1, TextUtils.DeclineCompoundNumber(42, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(43, 1, TextUtils.DeclineCompoundNumber(43, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(43, 2, TextUtils.DeclineCompoundNumber(43, 2, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(43, 3, TextUtils.DeclineCompoundNumber(43, 3, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(43, 4, TextUtils.DeclineCompoundNumber(43, 4, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(3, 1, StringUtils.CreditorQueueName2(3, 1, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(3, 2, StringUtils.CreditorQueueName2(3, 2, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(3, 3, StringUtils.CreditorQueueName2(3, 3, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(3, 4, StringUtils.CreditorQueueName2(3, 4, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(41, 1, StringUtils.CreditorQueueName2(41, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(42, 1, StringUtils.CreditorQueueName2(42, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(43, 1, StringUtils.CreditorQueueName2(43, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(43, 2, StringUtils.CreditorQueueName2(43, 2, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(43, 3, StringUtils.CreditorQueueName2(43, 3, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(43, 4, StringUtils.CreditorQueueName2(43, 4, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
             if (this.hasDefaultDebtor)
             {
-                this.labels.Add(new Label2(44, 1, TextUtils.DeclineCompoundNumber(44, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
-                this.labels.Add(new Label2(44, 2, TextUtils.DeclineCompoundNumber(44, 2, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
-                this.labels.Add(new Label2(44, 3, TextUtils.DeclineCompoundNumber(44, 3, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
-                this.labels.Add(new Label2(44, 4, TextUtils.DeclineCompoundNumber(44, 4, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+                this.labels.Add(new Label2(44, 1, StringUtils.CreditorQueueName2(44, 1, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+                this.labels.Add(new Label2(44, 2, StringUtils.CreditorQueueName2(44, 2, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+                this.labels.Add(new Label2(44, 3, StringUtils.CreditorQueueName2(44, 3, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
+                this.labels.Add(new Label2(44, 4, StringUtils.CreditorQueueName2(44, 4, false, OBVEVO.Domain.Declension.Padezh.Nominative)));
             }
             // Kind 50 gets levels 1 to 4 like kind 3, with the same default-debtor declension.
             byte kind = 50;
-            this.labels.Add(new Label2(kind, 1, TextUtils.DeclineCompoundNumber(kind, 1, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(kind, 2, TextUtils.DeclineCompoundNumber(kind, 2, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(kind, 3, TextUtils.DeclineCompoundNumber(kind, 3, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
-            this.labels.Add(new Label2(kind, 4, TextUtils.DeclineCompoundNumber(kind, 4, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(kind, 1, StringUtils.CreditorQueueName2(kind, 1, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(kind, 2, StringUtils.CreditorQueueName2(kind, 2, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(kind, 3, StringUtils.CreditorQueueName2(kind, 3, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
+            this.labels.Add(new Label2(kind, 4, StringUtils.CreditorQueueName2(kind, 4, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative)));
         }
         
         /// <summary>
@@ -170,29 +170,29 @@ namespace Reporting
             this.records = from row in this.creditorRows
                            select new RecordRow((DataRow)row);
             
-            this.writer.AppendLine(StringTable.azr());
+            this.writer.WriteLogText(StringTable.azr());
             this.messages.Clear();
             
             // Head rows (SessionId equals A) lacking Value4 are reported only while some active
             // registry row still points at them.
             using (var enumerator = (
                 from row in this.creditorRows
-                where row.SessionId == row.A && row.IsValue4Null()
+                where row.root_id == row.registry_id && row.Isnumber_lineNull()
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    if (this.registryRows.Where(r => r.IsActive && r.CreditorId == current.A).Count() > 0)
+                    if (this.registryRows.Where(r => r.include && r.registry_id == current.registry_id).Count() > 0)
                     {
                         this.valueText = StringTable.CW();
-                        if (!current.IsValue5Null())
-                            this.valueText = current.c.ToShortDateString();
+                        if (!current.Isdate_inNull())
+                            this.valueText = current.date_in.ToShortDateString();
                         this.messages.Add(
                             string.Format(
                                 StringTable.azS(),
-                                current.Description,
-                                current.Gateway,
+                                current._queueString,
+                                current._name,
                                 this.valueText
                             )
                         );
@@ -206,9 +206,9 @@ namespace Reporting
             
             this.messages.Clear();
             // Gaps are searched over the creditor numbers of all kinds together, not per kind.
-            var numbers = this.creditorRows.Where(row => !row.IsValue3Null())
-                .OrderBy(row => row.b)
-                .Select(row => row.b);
+            var numbers = this.creditorRows.Where(row => !row.Iscreditor_noNull())
+                .OrderBy(row => row.creditor_no)
+                .Select(row => row.creditor_no);
             var gaps = this.FindGaps(numbers);
             if (gaps.Count > 0)
             {
@@ -222,13 +222,13 @@ namespace Reporting
             // lines.
             this.lines = from first in this.creditorRows
                          from second in this.creditorRows
-                         where first.SessionId == second.SessionId &&
-                             !first.IsValue17Null() &&
-                             second.SessionId == second.A &&
-                             !second.IsValue3Null() &&
-                             !first.IsValue3Null() &&
-                             first.b != second.b
-                         select string.Format(StringTable.dEv(), first.Description, first.Gateway, first.b, second.b);
+                         where first.root_id == second.root_id &&
+                             !first.Issave_changed_dateNull() &&
+                             second.root_id == second.registry_id &&
+                             !second.Iscreditor_noNull() &&
+                             !first.Iscreditor_noNull() &&
+                             first.creditor_no != second.creditor_no
+                         select string.Format(StringTable.dEv(), first._queueString, first._name, first.creditor_no, second.creditor_no);
             this.WriteSection(StringTable.azt(), this.lines.ToList());
             
             // Returned lists replace "messages". The Clear calls below empty whichever list is
@@ -254,18 +254,18 @@ namespace Reporting
             // but none starting on exactly that date.
             using (var enumerator = (
                 from row in this.creditorRows
-                where !row.IsValue5Null() && row.IsValue16Null()
+                where !row.Isdate_inNull() && row.Isis_movedNull()
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    if (this.registryRows.Any(r => r.CreditorId == current.SessionId && r.IsActive) &&
-                        !this.registryRows.Any(r => r.IsActive &&
-                            !r.IsTitleNull() &&
-                            r.CreditorId == current.SessionId &&
-                            DateTime.Compare(r.StartDate2, current.c) == 0))
-                        this.messages.Add(string.Format(StringTable.azx(), current.Description, current.Gateway));
+                    if (this.registryRows.Any(r => r.registry_id == current.root_id && r.include) &&
+                        !this.registryRows.Any(r => r.include &&
+                            !r.Isdate_inNull() &&
+                            r.registry_id == current.root_id &&
+                            DateTime.Compare(r.date_in, current.date_in) == 0))
+                        this.messages.Add(string.Format(StringTable.azx(), current._queueString, current._name));
                 }
             }
             this.WriteSection(StringTable.azY(), this.messages);
@@ -274,7 +274,7 @@ namespace Reporting
             // problems" message.
             if (this.hasErrors)
             {
-                this.writer.AppendLine(StringTable.ao());
+                this.writer.WriteLogText(StringTable.ao());
                 return;
             }
             this.WriteMessage(StringTable.azy());
@@ -284,7 +284,7 @@ namespace Reporting
         /// Kinds 1, 2, 3, 10, then 41 to 44, then 50 form separate numbering groups. A number may
         /// repeat across groups but not within one.
         /// </summary>
-        private void CheckDuplicateNumbers(IList<CreditorRegistryDataSet.CreditorRow> rows)
+        private void CheckDuplicateNumbers(IList<CreditorRegistryDS.CreditorRegistryRow> rows)
         {
             var list = new ArrayList();
             var collection = new ArrayList();
@@ -302,26 +302,26 @@ namespace Reporting
             this.WriteSection(StringTable.azZ(), list.ToArray().Distinct().ToList());
         }
         
-        private ArrayList FindDuplicateNumbers(IList<CreditorRegistryDataSet.CreditorRow> rows, IEnumerable<int> kinds)
+        private ArrayList FindDuplicateNumbers(IList<CreditorRegistryDS.CreditorRegistryRow> rows, IEnumerable<int> kinds)
         {
             var arrayList = new ArrayList();
             var list = (
                 from row in rows
-                where kinds.Contains((int)row.D)
+                where kinds.Contains((int)row.queue)
                 select row).ToList();
                 
             using (var enumerator = (
                 from row in list
-                where row.SessionId == row.A && !row.IsValue3Null()
-                select row).OrderBy(row => row.b).GetEnumerator())
+                where row.root_id == row.registry_id && !row.Iscreditor_noNull()
+                select row).OrderBy(row => row.creditor_no).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
                     // A duplicate is the same number on a row of another "a" group. Rows sharing
                     // "a" may repeat a number.
-                    if (list.Any(row => !row.IsValue3Null() && row.b == current.b && row.a != current.a))
-                        arrayList.Add(string.Format(StringTable.azz(), current.Description, current.Gateway, current.b));
+                    if (list.Any(row => !row.Iscreditor_noNull() && row.creditor_no == current.creditor_no && row.contact_id != current.contact_id))
+                        arrayList.Add(string.Format(StringTable.azz(), current._queueString, current._name, current.creditor_no));
                 }
             }
             return arrayList;
@@ -330,7 +330,7 @@ namespace Reporting
         /// <summary>
         /// Uses the same three kind groups as CheckDuplicateNumbers.
         /// </summary>
-        private void CheckNumberConsistency(IList<CreditorRegistryDataSet.CreditorRow> rows)
+        private void CheckNumberConsistency(IList<CreditorRegistryDS.CreditorRegistryRow> rows)
         {
             var list = new ArrayList();
             var collection = new ArrayList();
@@ -351,15 +351,15 @@ namespace Reporting
         /// Reports each "a" group whose numbered rows carry more than one distinct number. The
         /// group is named after its lowest-numbered row.
         /// </summary>
-        private ArrayList FindInconsistentNumbers(IList<CreditorRegistryDataSet.CreditorRow> rows, IEnumerable<int> kinds)
+        private ArrayList FindInconsistentNumbers(IList<CreditorRegistryDS.CreditorRegistryRow> rows, IEnumerable<int> kinds)
         {
             var arrayList = new ArrayList();
             var enumerable = 
                 from row in rows
-                where kinds.Contains((int)row.D)
+                where kinds.Contains((int)row.queue)
                 select row;
             
-            using (var enumerator = enumerable.Select(row => row.a)
+            using (var enumerator = enumerable.Select(row => row.contact_id)
                 .Distinct()
                 .GetEnumerator())
             {
@@ -368,18 +368,18 @@ namespace Reporting
                     var current = enumerator.Current;
                     var ordered = (
                         from row in enumerable
-                        where row.a == current && !row.IsValue3Null()
-                        select row).OrderBy(row => row.b);
+                        where row.contact_id == current && !row.Iscreditor_noNull()
+                        select row).OrderBy(row => row.creditor_no);
                                         
                     // Numbers are compared as strings after ordering. Distinct keeps the first
                     // occurrence, so the joined list stays ascending.
-                    var source = ordered.Select(row => row.b.ToString()).Distinct();
+                    var source = ordered.Select(row => row.creditor_no.ToString()).Distinct();
                     if (source.Count() > 1)
                     {
                         var str = source.Aggregate((x, y) => x + StringTable.LocalText487() + y);
                         arrayList.Add(string.Format(StringTable.BAa(), 
-                            ordered.ElementAtOrDefault(0).Description, 
-                            ordered.ElementAtOrDefault(0).Gateway, 
+                            ordered.ElementAtOrDefault(0)._queueString, 
+                            ordered.ElementAtOrDefault(0)._name, 
                             str));
                     }
                 }
@@ -396,10 +396,10 @@ namespace Reporting
             this.records = from row in this.registryRows
                            select new RecordRow((DataRow)row);
             
-            this.writer.AppendLine(StringTable.BAB());
+            this.writer.WriteLogText(StringTable.BAB());
             this.lines = from row in this.registryRows
-                         where row.IsActive && row.IsOwnerNull()
-                         select string.Format(StringTable.dEW(), row.StatusText, row.CreditorCode);
+                         where row.include && row.Isclaim_noNull()
+                         select string.Format(StringTable.dEW(), row._queueString, row._name);
                         
             this.WriteSection(StringTable.BAb(), this.lines.ToList());
             this.messages.Clear();
@@ -412,7 +412,7 @@ namespace Reporting
                 {
                     var current = enumerator.Current;
                     var source = from row in this.registryRows
-                                 where !row.IsCategoryNull() && row.ProfileId == row.Identifier && row.StatusCode == current && !row.IsVerified
+                                 where !row.Isclaim_sumNull() && row.root_id == row.claim_id && row._queue == current && !row.is_archive
                                  select row;
                                     
                     var sameKind = source.Select(row => row).ToList();
@@ -421,14 +421,14 @@ namespace Reporting
                     // pair's identical line.
                     this.lines = from first in sameKind
                                  from second in sameKind
-                                 where first.Identifier != second.Identifier &&
-                                     first.StatusCode == second.StatusCode &&
-                                     first.Amount == second.Amount &&
-                                     first.Rank == second.Rank &&
-                                     (first.IsColumn45Null() && second.IsColumn45Null() ||
-                                     !first.IsColumn45Null() && !second.IsColumn45Null() && first.SupplierId != second.SupplierId)
-                                 orderby first.Amount
-                                 select string.Format(StringTable.dEw(), first.StatusText, first.CreditorCode, first.Amount);
+                                 where first.claim_id != second.claim_id &&
+                                     first._queue == second._queue &&
+                                     first.claim_sum == second.claim_sum &&
+                                     first.status == second.status &&
+                                     (first.Isclaim_group_idNull() && second.Isclaim_group_idNull() ||
+                                     !first.Isclaim_group_idNull() && !second.Isclaim_group_idNull() && first.claim_group_id != second.claim_group_id)
+                                 orderby first.claim_sum
+                                 select string.Format(StringTable.dEw(), first._queueString, first._name, first.claim_sum);
                                 
                     this.messages.AddRange(this.lines.Distinct().ToList());
                 }
@@ -438,13 +438,13 @@ namespace Reporting
             // Non-head rows with Column38 whose amount differs from their profile's head row.
             this.lines = from first in this.registryRows
                          from second in this.registryRows
-                         where first.ProfileId == second.ProfileId &&
-                             !first.IsColumn38Null() &&
-                             second.ProfileId == second.Identifier &&
-                             !first.IsCategoryNull() &&
-                             !second.IsCategoryNull() &&
-                             first.Amount != second.Amount
-                         select string.Format(StringTable.dEv(), first.StatusText, first.CreditorCode, first.Amount, second.Amount);
+                         where first.root_id == second.root_id &&
+                             !first.Isprev_group_idNull() &&
+                             second.root_id == second.claim_id &&
+                             !first.Isclaim_sumNull() &&
+                             !second.Isclaim_sumNull() &&
+                             first.claim_sum != second.claim_sum
+                         select string.Format(StringTable.dEv(), first._queueString, first._name, first.claim_sum, second.claim_sum);
                         
             this.WriteSection(StringTable.azt(), this.lines.ToList());
             this.messages = this.FindSequenceGaps(this.records, true);
@@ -468,46 +468,46 @@ namespace Reporting
             // Rows that are not their profile's head yet carry an ordinal.
             using (var enumerator = (
                 from row in this.registryRows
-                where row.ProfileId != row.Identifier && !row.IsOrdinalNull()
+                where row.root_id != row.claim_id && !row.Isexclude_dateNull()
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
                     this.valueText = StringTable.CW();
-                    if (!current.IsOwnerNull())
-                        this.valueText = current.Count.ToString();
-                    this.messages.Add(string.Format(StringTable.BAd(), current.StatusText, current.CreditorCode, this.valueText));
+                    if (!current.Isclaim_noNull())
+                        this.valueText = current.claim_no.ToString();
+                    this.messages.Add(string.Format(StringTable.BAd(), current._queueString, current._name, this.valueText));
                 }
             }
             this.WriteSection(StringTable.BAE(), this.messages);
             // Same pairing as above, comparing the active flag instead of the amount.
             this.lines = from first in this.registryRows
                          from second in this.registryRows
-                         where first.ProfileId == second.ProfileId &&
-                             !first.IsColumn38Null() &&
-                             second.ProfileId == second.Identifier &&
-                             first.IsActive != second.IsActive
+                         where first.root_id == second.root_id &&
+                             !first.Isprev_group_idNull() &&
+                             second.root_id == second.claim_id &&
+                             first.include != second.include
                          select string.Format(StringTable.dEX(),
-                             first.StatusText,
-                             first.CreditorCode,
-                             Conversions.ToString(Interaction.IIf(first.IsActive, StringTable.ao(), StringTable.dEx())),
-                             Conversions.ToString(Interaction.IIf(second.IsActive, StringTable.ao(), StringTable.dEx())));
+                             first._queueString,
+                             first._name,
+                             Conversions.ToString(Interaction.IIf(first.include, StringTable.ao(), StringTable.dEx())),
+                             Conversions.ToString(Interaction.IIf(second.include, StringTable.ao(), StringTable.dEx())));
                         
             this.WriteSection(StringTable.BAe(), this.lines.ToList());
             // Rows starting after their head row's creation date. The printed value falls back to
             // the blank text when the column is DBNull.
             this.lines = from first in this.registryRows
                          from second in this.registryRows
-                         where first.ProfileId == second.ProfileId &&
-                             second.ProfileId == second.Identifier &&
-                             first.IsColumn37Null() &&
-                             !first.IsTitleNull() &&
-                             !second.IsOrdinalNull() &&
-                             DateTime.Compare(first.StartDate2, second.Created) > 0
+                         where first.root_id == second.root_id &&
+                             second.root_id == second.claim_id &&
+                             first.Isnext_idNull() &&
+                             !first.Isdate_inNull() &&
+                             !second.Isexclude_dateNull() &&
+                             DateTime.Compare(first.date_in, second.exclude_date) > 0
                          select string.Format(StringTable.BAd(),
-                             first.StatusText,
-                             first.CreditorCode,
+                             first._queueString,
+                             first._name,
                              Conversions.ToString(Interaction.IIf(
                                  Information.IsDBNull(first[StringTable.azP()]),
                                  StringTable.CW(),
@@ -524,7 +524,7 @@ namespace Reporting
             this.CheckInactiveReferences(3);
             if (this.hasErrors)
             {
-                this.writer.AppendLine(StringTable.ao());
+                this.writer.WriteLogText(StringTable.ao());
                 return;
             }
             this.WriteMessage(StringTable.azy());
@@ -540,20 +540,20 @@ namespace Reporting
             
             using (var enumerator = (
                 from row in this.registryRows
-                where !row.IsGroupNull() && !row.IsTitleNull() && row.StatusCode == kind && AmountQueries.IsSpecialPair(row.StatusCode, row.Priority)
+                where !row.Isclaim_ref_idNull() && !row.Isdate_inNull() && row._queue == kind && CreditorClaimBO.IsPercentPart(row._queue, row._part)
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    if (this.registryRows.Where(r => r.ProfileId == current.ReferenceId3 &&
-                        !r.IsTitleNull() &&
-                        !(DateTime.Compare(r.StartDate2, current.StartDate2) > 0)).Count() == 0)
+                    if (this.registryRows.Where(r => r.root_id == current.claim_ref_id &&
+                        !r.Isdate_inNull() &&
+                        !(DateTime.Compare(r.date_in, current.date_in) > 0)).Count() == 0)
                     {
                         this.valueText = StringTable.CW();
-                        if (!current.IsOwnerNull())
-                            this.valueText = current.Count.ToString();
-                        this.messages.Add(string.Format(StringTable.BAf(), current.CreditorCode, this.valueText));
+                        if (!current.Isclaim_noNull())
+                            this.valueText = current.claim_no.ToString();
+                        this.messages.Add(string.Format(StringTable.BAf(), current._name, this.valueText));
                     }
                 }
             }
@@ -584,23 +584,23 @@ namespace Reporting
             
             using (var enumerator = (
                 from row in this.registryRows
-                where !row.IsGroupNull() && row.Identifier == row.ProfileId && row.IsActive && row.StatusCode == kind && AmountQueries.IsSpecialPair(row.StatusCode, row.Priority)
+                where !row.Isclaim_ref_idNull() && row.claim_id == row.root_id && row.include && row._queue == kind && CreditorClaimBO.IsPercentPart(row._queue, row._part)
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    var referenced = this.registryRows.FirstOrDefault(r => r.Identifier == current.ReferenceId3);
-                    if (referenced != null && !referenced.IsActive)
+                    var referenced = this.registryRows.FirstOrDefault(r => r.claim_id == current.claim_ref_id);
+                    if (referenced != null && !referenced.include)
                     {
                         this.valueText = StringTable.CW();
-                        if (!referenced.IsCategoryNull())
-                            this.valueText = referenced.Amount.ToString();
-                        this.messages.Add(string.Format(StringTable.BAH(), referenced.StatusText, referenced.CreditorCode, this.valueText));
+                        if (!referenced.Isclaim_sumNull())
+                            this.valueText = referenced.claim_sum.ToString();
+                        this.messages.Add(string.Format(StringTable.BAH(), referenced._queueString, referenced._name, this.valueText));
                         this.valueText = StringTable.CW();
-                        if (!current.IsCategoryNull())
-                            this.valueText = current.Amount.ToString();
-                        this.messages.Add(string.Format(StringTable.BAH(), current.StatusText, current.CreditorCode, this.valueText));
+                        if (!current.Isclaim_sumNull())
+                            this.valueText = current.claim_sum.ToString();
+                        this.messages.Add(string.Format(StringTable.BAH(), current._queueString, current._name, this.valueText));
                     }
                 }
             }
@@ -626,40 +626,40 @@ namespace Reporting
         {
             this.hasErrors = false;
             this.records = from row in this.secondaryRows
-                           select new RecordRow((DataRow)row, this.FindRegistryRow(row.AltId));
+                           select new RecordRow((DataRow)row, this.FindRegistryRow(row.claim_id));
             
-            var assignment = new Assignment(this.procedureId, null);
-            var list = new List<CreditorRegistryDataSet.CreditorRow2>();
+            var assignment = new RegistryTotalsArgs(this.procedureId, null);
+            var list = new List<CreditorRegistryDS.CreditorClaimHistoryRow>();
             // One load per label, with the status code mapped from its kind and level. Loads are
             // cut off at DateTime.MaxValue, so no date limit applies.
             foreach (var current in this.labels)
-                list.AddRange(ReportBuilder.LoadLots(assignment, current.Kind(), AmountQueries.MapStatusToCode((long)current.Kind(), (long)current.Level()), false, DateTime.MaxValue, false, null));
+                list.AddRange(RegistryFacade.GetCreditorClaimHistoryListByQueue(assignment, current.Kind(), CreditorClaimBO.ConvertClaimPart(current.Kind(), current.Level()), false, DateTime.MaxValue, false, null));
                 
-            var lots = list.Select(row => new RecordRow((DataRow)row, this.FindRegistryRow(row.AltId)));
+            var lots = list.Select(row => new RecordRow((DataRow)row, this.FindRegistryRow(row.claim_id)));
             
-            this.writer.AppendLine(StringTable.BAi());
+            this.writer.WriteLogText(StringTable.BAi());
             this.messages.Clear();
             
             // Head rows lacking ColB are reported only while an active registry row of their
             // profile exists.
             using (var enumerator = (
                 from row in this.secondaryRows
-                where row.ParentId == row.RegistryId && row.IsColBNull()
+                where row.root_id == row.hist_id && row.Isnumber_lineNull()
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    if (this.registryRows.Where(r => r.IsActive && r.ProfileId == current.AltId).Count() > 0)
+                    if (this.registryRows.Where(r => r.include && r.root_id == current.claim_id).Count() > 0)
                     {
                         this.valueText = StringTable.CW();
-                        if (!current.IsColCNull())
-                            this.valueText = current.CreatedDate.ToShortDateString();
-                        var registryRow = this.FindRegistryRow(current.AltId);
-                        var text = registryRow.CreditorCode;
-                        if (!registryRow.IsOwnerNull())
-                            text = string.Format(StringTable.BAJ(), registryRow.Count, text);
-                        this.messages.Add(string.Format(StringTable.BAj(), registryRow.StatusText, text, this.valueText));
+                        if (!current.Isdate_inNull())
+                            this.valueText = current.date_in.ToShortDateString();
+                        var registryRow = this.FindRegistryRow(current.claim_id);
+                        var text = registryRow._name;
+                        if (!registryRow.Isclaim_noNull())
+                            text = string.Format(StringTable.BAJ(), registryRow.claim_no, text);
+                        this.messages.Add(string.Format(StringTable.BAj(), registryRow._queueString, text, this.valueText));
                     }
                 }
             }
@@ -684,37 +684,37 @@ namespace Reporting
             // before that date.
             using (var enumerator = (
                 from row in this.secondaryRows
-                where !row.IsColCNull()
+                where !row.Isdate_inNull()
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    var registryRow = this.FindRegistryRow(current.AltId);
-                    if (registryRow.IsActive && 
-                        this.registryRows.Where(r => r.ProfileId == current.AltId &&
-                            !(DateTime.Compare(r.StartDate2, current.CreatedDate) > 0)).Count() == 0)
+                    var registryRow = this.FindRegistryRow(current.claim_id);
+                    if (registryRow.include && 
+                        this.registryRows.Where(r => r.root_id == current.claim_id &&
+                            !(DateTime.Compare(r.date_in, current.date_in) > 0)).Count() == 0)
                     {
                         this.messages.Add(this.DescribeSecondaryRow(current, registryRow));
                     }
                 }
             }
             this.WriteSection(StringTable.BAl(), this.messages);
-            this.messages = this.CheckTotals(new SalesReport(assignment));
+            this.messages = this.CheckTotals(new RegistryTotalsCalculator(assignment));
             this.WriteSection(StringTable.BAM(), this.messages);
             this.messages.Clear();
             
             // Rows modified after creation whose profile still has an active registry row.
             using (var enumerator = (
                 from row in this.secondaryRows
-                where DateTime.Compare(row.CreatedDate, row.ModifiedDate) < 0
+                where DateTime.Compare(row.date_in, row.date_paid) < 0
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    var registryRow = this.FindRegistryRow(current.AltId);
-                    if (this.registryRows.Where(r => r.IsActive && r.ProfileId == current.AltId).Count() > 0)
+                    var registryRow = this.FindRegistryRow(current.claim_id);
+                    if (this.registryRows.Where(r => r.include && r.root_id == current.claim_id).Count() > 0)
                         this.messages.Add(this.DescribeSecondaryRow(current, registryRow));
                 }
             }
@@ -722,7 +722,7 @@ namespace Reporting
             
             if (this.hasErrors)
             {
-                this.writer.AppendLine(StringTable.ao());
+                this.writer.WriteLogText(StringTable.ao());
                 return;
             }
             this.WriteMessage(StringTable.azy());
@@ -732,18 +732,18 @@ namespace Reporting
         /// Number is shown only when ColB is set. The amount prefixes the code only when the
         /// category is set.
         /// </summary>
-        private string DescribeSecondaryRow(CreditorRegistryDataSet.CreditorRow2 row, CreditorRegistryDataSet.CreditorRegistryRow registryRow)
+        private string DescribeSecondaryRow(CreditorRegistryDS.CreditorClaimHistoryRow row, CreditorRegistryDS.CreditorClaimRow registryRow)
         {
             this.valueText = StringTable.CW();
             
-            if (!row.IsColBNull())
-                this.valueText = row.Number.ToString();
+            if (!row.Isnumber_lineNull())
+                this.valueText = row.number_line.ToString();
                 
-            var text = registryRow.CreditorCode;
-            if (!registryRow.IsCategoryNull())
-                text = string.Format(StringTable.BAJ(), registryRow.Amount, text);
+            var text = registryRow._name;
+            if (!registryRow.Isclaim_sumNull())
+                text = string.Format(StringTable.BAJ(), registryRow.claim_sum, text);
                 
-            return string.Format(StringTable.BAN(), registryRow.StatusText, text, this.valueText);
+            return string.Format(StringTable.BAN(), registryRow._queueString, text, this.valueText);
         }
         
         /// <summary>
@@ -753,31 +753,31 @@ namespace Reporting
         {
             this.hasErrors = false;
             this.records = from row in this.accountRows
-                           select new RecordRow((DataRow)row, this.FindRegistryRow(row.RefKey));
+                           select new RecordRow((DataRow)row, this.FindRegistryRow(row.claim_id));
             
-            this.writer.AppendLine(StringTable.BAn());
+            this.writer.WriteLogText(StringTable.BAn());
             this.messages.Clear();
             
             // Head rows lacking a number are reported only while an active registry row of their
             // profile exists.
             using (var enumerator = (
                 from row in this.accountRows
-                where row.OwnerId == row.Key && row.IsNumberNull()
+                where row.root_id == row.pawn_id && row.Isnumber_lineNull()
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    if (this.registryRows.Where(r => r.IsActive && r.ProfileId == current.RefKey).Count() > 0)
+                    if (this.registryRows.Where(r => r.include && r.root_id == current.claim_id).Count() > 0)
                     {
                         this.valueText = StringTable.CW();
-                        if (!current.IsColumn2Null())
-                            this.valueText = current.Date.ToShortDateString();
-                        var registryRow = this.FindRegistryRow(current.RefKey);
-                        var text = registryRow.CreditorCode;
-                        if (!registryRow.IsOwnerNull())
-                            text = string.Format(StringTable.BAJ(), registryRow.Count, text);
-                        this.messages.Add(string.Format(StringTable.BAO(), registryRow.StatusText, text, this.valueText));
+                        if (!current.Isdate_inNull())
+                            this.valueText = current.date_in.ToShortDateString();
+                        var registryRow = this.FindRegistryRow(current.claim_id);
+                        var text = registryRow._name;
+                        if (!registryRow.Isclaim_noNull())
+                            text = string.Format(StringTable.BAJ(), registryRow.claim_no, text);
+                        this.messages.Add(string.Format(StringTable.BAO(), registryRow._queueString, text, this.valueText));
                     }
                 }
             }
@@ -802,24 +802,24 @@ namespace Reporting
             // that date.
             using (var enumerator = (
                 from row in this.accountRows
-                where !row.IsColumn2Null()
+                where !row.Isdate_inNull()
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    var registryRow = this.FindRegistryRow(current.RefKey);
-                    if (registryRow.IsActive && 
-                        this.registryRows.Where(r => r.ProfileId == current.RefKey &&
-                            !(DateTime.Compare(r.StartDate2, current.Date) > 0)).Count() == 0)
+                    var registryRow = this.FindRegistryRow(current.claim_id);
+                    if (registryRow.include && 
+                        this.registryRows.Where(r => r.root_id == current.claim_id &&
+                            !(DateTime.Compare(r.date_in, current.date_in) > 0)).Count() == 0)
                     {
                         this.valueText = StringTable.CW();
-                        if (!current.IsNumberNull())
-                            this.valueText = current.Number.ToString();
-                        var text = registryRow.CreditorCode;
-                        if (!registryRow.IsOwnerNull())
-                            text = string.Format(StringTable.BAJ(), registryRow.Count, text);
-                        this.messages.Add(string.Format(StringTable.BAQ(), registryRow.StatusText, text, this.valueText));
+                        if (!current.Isnumber_lineNull())
+                            this.valueText = current.number_line.ToString();
+                        var text = registryRow._name;
+                        if (!registryRow.Isclaim_noNull())
+                            text = string.Format(StringTable.BAJ(), registryRow.claim_no, text);
+                        this.messages.Add(string.Format(StringTable.BAQ(), registryRow._queueString, text, this.valueText));
                     }
                 }
             }
@@ -827,7 +827,7 @@ namespace Reporting
             
             if (this.hasErrors)
             {
-                this.writer.AppendLine(StringTable.ao());
+                this.writer.WriteLogText(StringTable.ao());
                 return;
             }
             this.WriteMessage(StringTable.azy());
@@ -838,62 +838,62 @@ namespace Reporting
         /// the stored values. The comparison is between strings formatted with the same format
         /// strings, so differences hidden by that formatting are not reported.
         /// </summary>
-        private ArrayList CheckTotals(SalesReport report)
+        private ArrayList CheckTotals(RegistryTotalsCalculator report)
         {
             var arrayList = new ArrayList();
             using (var enumerator = (
                 from row in this.secondaryRows
-                where row.ParentId != row.RegistryId
+                where row.root_id != row.hist_id
                 select row).GetEnumerator())
             {
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    var registryRow = this.FindRegistryRow(current.AltId);
+                    var registryRow = this.FindRegistryRow(current.claim_id);
                     var related = (from row in this.registryRows
-                                   where row.ProfileId == current.AltId
+                                   where row.root_id == current.claim_id
                                    select row).ToList();
                                 
                     // -1 means the row is unnumbered. The number clause below then cannot match,
                     // and only the date clause selects earlier rows.
                     var limitNumber = -1L;
-                    var limitDate = current.ModifiedDate;
-                    if (!current.IsColBNull())
-                        limitNumber = current.Number;
+                    var limitDate = current.date_paid;
+                    if (!current.Isnumber_lineNull())
+                        limitNumber = current.number_line;
                         
                     // Earlier rows for the same registry entry: those modified at or before this
                     // row, or numbered below it. The current row qualifies through its own
                     // ModifiedDate.
                     var previous = (from row in this.secondaryRows
-                                    where row.AltId == current.AltId && 
-                                        (DateTime.Compare(row.ModifiedDate, limitDate) <= 0 || 
-                                        !row.IsColBNull() && row.Number < limitNumber)
+                                    where row.claim_id == current.claim_id && 
+                                        (DateTime.Compare(row.date_paid, limitDate) <= 0 || 
+                                        !row.Isnumber_lineNull() && row.number_line < limitNumber)
                                     select row).ToList();
                                         
                     // Expected total is this row's allocation share for its registry entry's
                     // status code and priority.
-                    decimal amount = report.GetAllocationShare(current, registryRow.StatusCode, registryRow.Priority);
+                    decimal amount = report.CalcHistoryPercent(current, registryRow._queue, registryRow._part);
                     var expectedTotal = amount.ToString(StringTable.uE());
                     // Expected balance is computed from the earlier rows and all registry rows of
                     // the same profile, between this row's created and modified dates.
-                    amount = SalesReport.CalculateRemainingAmount(previous, related, current.CreatedDate, current.ModifiedDate);
+                    amount = RegistryTotalsCalculator.GetRestSumByHistoryId(previous, related, current.date_in, current.date_paid, Guid.Empty);
                     var expectedBalance = amount.ToString(StringTable.ss());
                     
                     this.valueText = StringTable.CW();
-                    if (!current.IsColBNull())
-                        this.valueText = current.Number.ToString();
+                    if (!current.Isnumber_lineNull())
+                        this.valueText = current.number_line.ToString();
                         
-                    var text = registryRow.CreditorCode;
-                    if (!registryRow.IsOwnerNull())
-                        text = string.Format(StringTable.BAJ(), registryRow.Count, text);
+                    var text = registryRow._name;
+                    if (!registryRow.Isclaim_noNull())
+                        text = string.Format(StringTable.BAJ(), registryRow.claim_no, text);
                         
-                    if (string.CompareOrdinal(current.Total.ToString(StringTable.uE()), expectedTotal) != 0)
-                        arrayList.Add(string.Format(StringTable.BAR(), registryRow.StatusText, text, this.valueText, 
-                            current.Total.ToString(StringTable.uE()), expectedTotal));
+                    if (string.CompareOrdinal(current.percent.ToString(StringTable.uE()), expectedTotal) != 0)
+                        arrayList.Add(string.Format(StringTable.BAR(), registryRow._queueString, text, this.valueText, 
+                            current.percent.ToString(StringTable.uE()), expectedTotal));
                             
-                    if (string.CompareOrdinal(current.Balance.ToString(StringTable.ss()), expectedBalance) != 0)
-                        arrayList.Add(string.Format(StringTable.BAr(), registryRow.StatusText, text, this.valueText, 
-                            current.Balance.ToString(StringTable.ss()), expectedBalance));
+                    if (string.CompareOrdinal(current.sum_rest.ToString(StringTable.ss()), expectedBalance) != 0)
+                        arrayList.Add(string.Format(StringTable.BAr(), registryRow._queueString, text, this.valueText, 
+                            current.sum_rest.ToString(StringTable.ss()), expectedBalance));
                 }
             }
             return arrayList;
@@ -1009,7 +1009,7 @@ namespace Reporting
                     long kind = current.Kind();
                     long level = current.Level();
                     
-                    if (includeSpecial || !AmountQueries.IsSpecialPair(kind, level))
+                    if (includeSpecial || !CreditorClaimBO.IsPercentPart(kind, level))
                     {
                         var gaps = this.FindGaps(from row in rows
                                     where row.Position != -1L && row.StartValue == kind && row.EndValue == level
@@ -1053,7 +1053,7 @@ namespace Reporting
                     {
                         var array = (string[])gaps.ToArray(typeof(string));
                         arrayList.Add(string.Format(StringTable.BAt(), 
-                            TextUtils.DeclineCompoundNumber(current, 0, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative), 
+                            StringUtils.CreditorQueueName2(current, 0, this.hasDefaultDebtor, OBVEVO.Domain.Declension.Padezh.Nominative), 
                             array.Aggregate((x, y) => x + StringTable.LocalText487() + y)
                         ));
                     }
@@ -1193,24 +1193,24 @@ namespace Reporting
         /// <summary>
         /// Returns the first registry row with this Identifier, or null when there is none.
         /// </summary>
-        private CreditorRegistryDataSet.CreditorRegistryRow FindRegistryRow(Guid id)
+        private CreditorRegistryDS.CreditorClaimRow FindRegistryRow(Guid id)
         {
             return
                 (
                 from row in this.registryRows
-                where row.Identifier == id
+                where row.claim_id == id
                 select row).ElementAtOrDefault(0);
         }
         
         /// <summary>
         /// Returns the first secondary row whose RegistryId matches, or null.
         /// </summary>
-        private CreditorRegistryDataSet.CreditorRow2 FindSecondaryRow(Guid id)
+        private CreditorRegistryDS.CreditorClaimHistoryRow FindSecondaryRow(Guid id)
         {
             return
                 (
                 from row in this.secondaryRows
-                where row.RegistryId == id
+                where row.hist_id == id
                 select row).ElementAtOrDefault(0);
         }
         
@@ -1222,9 +1222,10 @@ namespace Reporting
         {
             if (items.Count > 0)
             {
-                this.writer.AppendLine(title);
-                this.writer.AppendLines(items);
-                this.writer.AppendLine(StringTable.ao());
+                this.writer.WriteLogText(title);
+                foreach (var item in items)
+                    this.writer.WriteLogText(Conversions.ToString(item));
+                this.writer.WriteLogText(StringTable.ao());
                 this.hasErrors = true;
             }
         }
@@ -1235,8 +1236,8 @@ namespace Reporting
         /// </summary>
         private void WriteMessage(string message)
         {
-            this.writer.AppendLine(message);
-            this.writer.AppendLine(StringTable.ao());
+            this.writer.WriteLogText(message);
+            this.writer.WriteLogText(StringTable.ao());
             this.hasErrors = true;
         }
     }

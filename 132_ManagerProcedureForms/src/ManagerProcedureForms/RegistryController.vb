@@ -581,10 +581,10 @@ Public Class RegistryController
             Return
         End Try
 
-        Dim validator As New RegistryValidator(Me.AMAState.ManProcId)
+        Dim validator As New Global.Reporting.ReportBuilder2(Me.AMAState.ManProcId)
         ' Validation finishes before the log form opens on its report file.
-        validator.Start()
-        Dim logForm As New OBVEVO.Common.FormViewLog("Проверка реестра на ошибки", validator.LogReportFile, True)
+        validator.Run()
+        Dim logForm As New OBVEVO.Common.FormViewLog("Проверка реестра на ошибки", validator.GetLogFilePath(), True)
         logForm.ShowDialog(DirectCast(Me.AMAState.View, Form))
     End Sub
 

@@ -21,7 +21,7 @@ namespace App.Data4
     /// Статичный класс с общими перечислениями и методами для них.
     /// </summary>
     [ComVisible(true)]
-    public static class RecordHelper
+    public static partial class RecordHelper
     {
         [DllImport("kernel32.dll", EntryPoint = "GetUserDefaultLCID")]
         public static extern int GetUserDefaultLCID();
@@ -757,35 +757,6 @@ namespace App.Data4
             return aRow[aColumn];
         }
 
-        public static string GetRowString(DataRow aRow, string aColumn, ValueKind aKind = ValueKind.Text)
-        {
-            if (aRow == null || aColumn == null || aColumn == string.Empty)
-                return null;
-            if (aRow.IsNull(aColumn))
-                return string.Empty;
-
-            switch (aKind)
-            {
-                case ValueKind.Int32:
-                case ValueKind.Int64:
-                    return Convert.ToString(aRow[aColumn]);
-                case ValueKind.Double:
-                    return Convert.ToDouble(aRow[aColumn]).ToString();
-                case ValueKind.Money:
-                    return Convert.ToDouble(aRow[aColumn]).ToString(StringTable.MoneyFormat());
-                case ValueKind.Date:
-                    return Convert.ToDateTime(aRow[aColumn]).ToShortDateString();
-                case ValueKind.Text:
-                case ValueKind.Boolean:
-                    return Convert.ToString(aRow[aColumn]);
-                case ValueKind.Number:
-                    return Convert.ToDouble(aRow[aColumn]).ToString(StringTable.NumberFormat());
-                case ValueKind.DateTime:
-                    return Convert.ToDateTime(aRow[aColumn]).ToString(StringTable.DateTimeFormat());
-            }
-            return null;
-        }
-
         public static bool GetRowBool(DataRow aRow, string aColumn)
         {
             if (aRow == null || aColumn == null || aColumn == string.Empty)
@@ -804,15 +775,6 @@ namespace App.Data4
             return Convert.ToInt32(aRow[aColumn]);
         }
 
-        public static long GetRowLong(DataRow aRow, string aColumn, long aDefault = 0L)
-        {
-            if (aRow == null || aColumn == null || aColumn == string.Empty)
-                return 0L;
-            if (aRow.IsNull(aColumn))
-                return aDefault;
-            return Convert.ToInt64(aRow[aColumn]);
-        }
-
         public static double GetRowDouble(DataRow aRow, string aColumn, double aDefault = 0d)
         {
             if (aRow == null || aColumn == null || aColumn == string.Empty)
@@ -820,24 +782,6 @@ namespace App.Data4
             if (aRow.IsNull(aColumn))
                 return aDefault;
             return Convert.ToDouble(aRow[aColumn]);
-        }
-
-        public static DateTime GetRowDate(DataRow aRow, string aColumn)
-        {
-            if (aRow == null || aColumn == null || aColumn == string.Empty)
-                return DateTime.MinValue;
-            if (aRow.IsNull(aColumn))
-                return DateTime.MinValue;
-            return Convert.ToDateTime(aRow[aColumn]);
-        }
-
-        public static Guid GetRowGuid(DataRow aRow, string aColumn)
-        {
-            if (aRow == null || aColumn == null || aColumn == string.Empty || aRow.IsNull(aColumn))
-                return Guid.Empty;
-
-            object value = aRow[aColumn];
-            return value == null ? default(Guid) : (Guid)value;
         }
 
         public static void SetRowValue(DataRow aRow, string aColumn, string aValue, ValueKind aKind)
@@ -1745,35 +1689,6 @@ namespace App.Data4
 
         #endregion Объекты Глобального Журнала
 
-        /// <summary>
-        ///     Тип значения поля строки таблицы.
-        /// </summary>
-        public enum ValueKind : int
-        {
-            Int32 = 0,
-
-            Int64 = 1,
-
-            Double = 2,
-
-            Money = 3,
-
-            Date = 4,
-
-            Text = 5,
-
-            Boolean = 6,
-
-            Number = 7,
-
-            DateTime = 8,
-
-            Guid = 9,
-
-            Decimal = 10,
-
-            Int16 = 11
-        }
 
         public enum EmployeeActivityType : int
         {
