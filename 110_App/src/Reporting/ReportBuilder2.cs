@@ -173,7 +173,7 @@ namespace Reporting
             this.writer.WriteLogText(StringTable.azr());
             this.messages.Clear();
             
-            // Head rows (SessionId equals A) lacking Value4 are reported only while some active
+            // Head rows (root_id equals registry_id) lacking number_line are reported only while some active
             // registry row still points at them.
             using (var enumerator = (
                 from row in this.creditorRows
@@ -217,7 +217,7 @@ namespace Reporting
                 this.WriteMessage(string.Format(StringTable.azT(), joined));
             }
             
-            // Self-join: each row carrying Value17 is compared with its session's head row, and
+            // Self-join: each row carrying save_changed_date is compared with its session's head row, and
             // each differing number is a line. A session with several such rows yields several
             // lines.
             this.lines = from first in this.creditorRows
@@ -250,7 +250,7 @@ namespace Reporting
             this.WriteSection(StringTable.azX(), this.lines.ToList());
             this.messages.Clear();
             
-            // Dated rows lacking Value16 are flagged when their session has active registry rows
+            // Dated rows lacking is_moved are flagged when their session has active registry rows
             // but none starting on exactly that date.
             using (var enumerator = (
                 from row in this.creditorRows
@@ -318,8 +318,8 @@ namespace Reporting
                 while (enumerator.MoveNext())
                 {
                     var current = enumerator.Current;
-                    // A duplicate is the same number on a row of another "a" group. Rows sharing
-                    // "a" may repeat a number.
+                    // A duplicate is the same number on a row of another contact_id group. Rows sharing
+                    // contact_id may repeat a number.
                     if (list.Any(row => !row.Iscreditor_noNull() && row.creditor_no == current.creditor_no && row.contact_id != current.contact_id))
                         arrayList.Add(string.Format(StringTable.azz(), current._queueString, current._name, current.creditor_no));
                 }
@@ -348,7 +348,7 @@ namespace Reporting
         }
         
         /// <summary>
-        /// Reports each "a" group whose numbered rows carry more than one distinct number. The
+        /// Reports each contact_id group whose numbered rows carry more than one distinct number. The
         /// group is named after its lowest-numbered row.
         /// </summary>
         private ArrayList FindInconsistentNumbers(IList<CreditorRegistryDS.CreditorRegistryRow> rows, IEnumerable<int> kinds)
@@ -416,7 +416,7 @@ namespace Reporting
                                  select row;
                                     
                     var sameKind = source.Select(row => row).ToList();
-                    // Pairs match on status, amount and rank. They also need Column45 null on both
+                    // Pairs match on status, amount and rank. They also need claim_group_id null on both
                     // sides, or set on both with different suppliers. Distinct removes the mirror
                     // pair's identical line.
                     this.lines = from first in sameKind
@@ -435,7 +435,7 @@ namespace Reporting
             }
             
             this.WriteSection(StringTable.BAC(), this.messages);
-            // Non-head rows with Column38 whose amount differs from their profile's head row.
+            // Non-head rows with prev_group_id whose amount differs from their profile's head row.
             this.lines = from first in this.registryRows
                          from second in this.registryRows
                          where first.root_id == second.root_id &&
@@ -531,7 +531,7 @@ namespace Reporting
         }
         
         /// <summary>
-        /// Reports special-pair rows of this kind whose ReferenceId3 profile has no titled row
+        /// Reports special-pair rows of this kind whose claim_ref_id profile has no dated row
         /// starting on or before theirs.
         /// </summary>
         private void CheckPredecessors(int kind)
@@ -640,7 +640,7 @@ namespace Reporting
             this.writer.WriteLogText(StringTable.BAi());
             this.messages.Clear();
             
-            // Head rows lacking ColB are reported only while an active registry row of their
+            // Head rows lacking number_line are reported only while an active registry row of their
             // profile exists.
             using (var enumerator = (
                 from row in this.secondaryRows
@@ -729,7 +729,7 @@ namespace Reporting
         }
         
         /// <summary>
-        /// Number is shown only when ColB is set. The amount prefixes the code only when the
+        /// Number is shown only when number_line is set. The amount prefixes the code only when the
         /// category is set.
         /// </summary>
         private string DescribeSecondaryRow(CreditorRegistryDS.CreditorClaimHistoryRow row, CreditorRegistryDS.CreditorClaimRow registryRow)
@@ -995,7 +995,7 @@ namespace Reporting
         
         /// <summary>
         /// Gaps in Position per kind and level label. Passing false skips pairs
-        /// AmountQueries.IsSpecialPair marks as special, which is how the creditor check excludes
+        /// CreditorClaimBO.IsPercentPart marks as special, which is how the creditor check excludes
         /// them.
         /// </summary>
         private ArrayList FindPositionGaps(IEnumerable<RecordRow> rows, bool includeSpecial = true)
@@ -1191,7 +1191,7 @@ namespace Reporting
         }
         
         /// <summary>
-        /// Returns the first registry row with this Identifier, or null when there is none.
+        /// Returns the first registry row with this claim_id, or null when there is none.
         /// </summary>
         private CreditorRegistryDS.CreditorClaimRow FindRegistryRow(Guid id)
         {
@@ -1203,7 +1203,7 @@ namespace Reporting
         }
         
         /// <summary>
-        /// Returns the first secondary row whose RegistryId matches, or null.
+        /// Returns the first secondary row whose hist_id matches, or null.
         /// </summary>
         private CreditorRegistryDS.CreditorClaimHistoryRow FindSecondaryRow(Guid id)
         {
