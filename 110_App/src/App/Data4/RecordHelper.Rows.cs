@@ -4,7 +4,7 @@ using App.Resources;
 
 namespace App.Data4
 {
-    public static partial class RecordHelper
+    static partial class RecordHelper
     {
         public static string GetRowString(DataRow aRow, string aColumn, ValueKind aKind = ValueKind.Text)
         {
