@@ -61,7 +61,11 @@ namespace GARTARO.Data.CS.UserPermission.Forms
         private void LoadUsers()
         {
             IList<User> users = _managerId == Guid.Empty ? _controller.GetUserList() : _controller.GetUserList(_managerId);
-            lbUsers.DataSource = new List<User>(users);
+            lbUsers.Items.Clear();
+            foreach (User user in users)
+            {
+                lbUsers.Items.Add(user);
+            }
         }
 
         private User SelectedUser => lbUsers.SelectedItem as User;
@@ -75,7 +79,7 @@ namespace GARTARO.Data.CS.UserPermission.Forms
                 Alert.Warning(this, "Введите логин нового пользователя");
                 return;
             }
-            var user = new User { Id = Guid.NewGuid(), ManagerId = _managerId, Login = login, FullName = login, Password = string.Empty };
+            var user = new User { Id = Guid.NewGuid(), ManagerId = _managerId, Login = login, FullName = login, Password = string.Empty, Position = string.Empty, Email = string.Empty };
             if (_isProPlus)
             {
                 using (var form = new FormUserRolesList(_conn, _currentUser, user, true, false))
