@@ -69,6 +69,9 @@ Namespace CreditorClaims
             ' The state must exist before the controller, whose AMAState reads View.State.
             _state = New WorkspaceState(Me)
             _controller = New MainController(Me)
+            ' The controller registers itself with WindowManager; the 140 forms (ContactEditForm,
+            ' DeptorBindingList) read the same controller from SectionNavigator.
+            SectionNavigator.Instance.SetController(_controller)
         End Sub
 
 #Region "IView"
