@@ -33,7 +33,7 @@ Partial Public Class MainController
         If valvinia.[mod].rmyf.binded.[Module].m_Зарегистрировать_Exception Is Nothing Then
             valvinia.[mod].rmyf.binded.[Module].m_Зарегистрировать_Exception = AddressOf OpenDocumentWithCode
         End If
-        Открыть_форму_работы_с_банковскими_выписками_модально(AMAState.MainForm, DB.g_Connection.ConnectionString, CreditorClaims.WorkspaceState.CurrentUser.Id, AMAState.ManProcId, bankStatementBridge)
+        valvinia.[mod].rmyf.binded.[Module].Открыть_форму_работы_с_банковскими_выписками_модально(AMAState.MainForm, DB.g_Connection.ConnectionString, CreditorClaims.WorkspaceState.CurrentUser.Id, AMAState.ManProcId, bankStatementBridge)
 
         ' The refresh runs after the modal dialog closes, so changes made in it are shown.
         DoCommand("Refresh")
@@ -145,20 +145,28 @@ Partial Public Class MainController
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The bank-statement module (rmyf) reports its internal errors here: they go to the diagnostics
+    ''' sender, as the RSEM module's do through its bridge.
+    ''' </summary>
+    Private Shared Sub OpenDocumentWithCode(className As String, message As String, stackTrace As String)
+        GenerateReport(className, message, stackTrace, "rmyf")
+    End Sub
+
     Public Shared Sub GenerateReport(reportKind As String,
                                      procedureCode As String,
                                      targetPath As String,
                                      Optional archiveFile As String = Nothing)
 
-        Dim instance = BackgroundThreadManager.Instance
+        Dim instance = CreditorClaims.TaskScheduler.Instance
         ' The task is queued before the busy check, so a worker that is already running picks it
         ' up from the queue.
-        instance.AddTask(reportKind, procedureCode, targetPath, archiveFile)
+        instance.QueueMessage(reportKind, procedureCode, targetPath, archiveFile)
 
         ' если фоновая задача уже запущена, что она будет читать наш таск
         If instance.IsBusy Then Return
 
-        instance.StartProcessing()
+        instance.RemoveFinishedTasks()
     End Sub
 
 

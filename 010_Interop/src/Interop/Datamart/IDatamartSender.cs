@@ -749,6 +749,15 @@ namespace Interop.Datamart
         РазделМайПроцедура_Отчеты_Утвердить_Один = 4401,
         РазделМайПроцедура_Отчеты_ОтправкаКредиторам = 4402,
         РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один = 4403,
-        РазделМайПроцедура_Отчеты_передан_АУ = 4404
+        РазделМайПроцедура_Отчеты_передан_АУ = 4404,
+        // r3b: the sections the bank-statement module's host (038 rmyf bind_ama) sends for the module's lot events;
+        // values not in the sources
+        DMS_MOD_RMYF_BANKSTATEMENT_SETTLLOTS = 9601,
+        DMS_MOD_RMYF_DECIDE_APPROVED = 9602,
+        DMS_MOD_RMYF_RETORG_DECIDE_LOWERMINPRICE = 9603,
+        DMS_MOD_RMYF_RETORG_DECIDE_LOWERMINPRICE_OTP = 9604,
+        DMS_MOD_RMYF_LOTCOPIED_WITHNOMINALPRICE = 9605,
+        DMS_MOD_RMYF_LOTCOPIED_WITHSTARTPRICE = 9606,
+        DMS_MOD_RMYF_ACCEPTOC_LOWER_MINSUM = 9607
     }
 }

@@ -157,8 +157,8 @@ namespace valvinia.mod.rmyf.bind_ama
                     if (ret_val.Перейти_к_следующей_выписке)
                     {
                         var section = ret_val.Отметить_как_учтённую
-                            ? Interop.Datamart.DMStatisticSections.DMS_MOD_RMYF_BANKSTATEMENT_MARKED_PROCESSED
-                            : Interop.Datamart.DMStatisticSections.DMS_MOD_RMYF_BANKSTATEMENT_NOT_MARKED_PROCESSED;
+                            ? Interop.Datamart.DMStatisticSections.Rmyf_GoToNextBankOrderAndCheckAsHandled
+                            : Interop.Datamart.DMStatisticSections.Rmyf_GoToNextBankOrder;
                         Interop.Datamart.DMStatisticSender.Instance.SendStatisticByManprocId(cn, manproc_id, section, null);
                     }
                 });
