@@ -7,7 +7,6 @@ Imports GARTARO.PacketRequest.Core.RequestSettings
 Imports GARTARO.PacketRequest.Factory
 Imports GARTARO.PacketRequest.Forms
 Imports valvinia.[mod].rmyf.binded
-Imports valvinia.[mod].rosa.binded
 Imports Interop.Datamart
 Imports DMStatisticSections = Interop.Datamart.DMStatisticSections
 Imports log4net
@@ -72,7 +71,7 @@ Partial Public Class MainController
                     ' Messages from the module are forwarded into the open progress window.
                     Dim adapter = New AmaModuleBridge(AMAState.MainForm, Sub(x) Progress.ShowMessage(x))
                     Try
-                        Прочитать_архив_и_отправить(DB.g_Connection.ConnectionString, fileName, adapter, AMAState.ManProcId, Common.g_IsPro, AMAState.MainForm)
+                        valvinia.[mod].obledor.binded.[Module].Прочитать_архив_и_отправить(DB.g_Connection.ConnectionString, fileName, adapter, AMAState.ManProcId, Common.g_IsPro, AMAState.MainForm)
 
                         Progress.CloseP()
                     Catch ex As FileNotFoundException
@@ -119,7 +118,7 @@ Partial Public Class MainController
                                                  End If
                                                  Progress.ShowMessage(x)
                                              End Sub)
-            Сформировать_заявку_на_открытие_спецсчетов(DB.g_Connection.ConnectionString, adapter, AMAState.ManProcId, Common.g_IsPro, AMAState.MainForm)
+            valvinia.[mod].obledor.binded.[Module].Сформировать_заявку_на_открытие_спецсчетов(DB.g_Connection.ConnectionString, adapter, AMAState.ManProcId, Common.g_IsPro, AMAState.MainForm)
 
             If progressStarted Then
                 Progress.CloseP()

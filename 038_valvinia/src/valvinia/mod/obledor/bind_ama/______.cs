@@ -447,10 +447,10 @@ namespace valvinia.mod.obledor.bind_ama
                 "", WinAPIWrapper.GetSystemIcon(MessageBoxIcon.Asterisk), 450))
             {
                 frm.ShowDialog();
-                if (frm.CustomButtonResult == CustomButtonResult.Cancel)
+                if (frm.CustomButtonResult == CustomButtonResult.None)
                     return null;
 
-                return frm.CustomButtonResult == CustomButtonResult.Yes;
+                return frm.CustomButtonResult == CustomButtonResult.Button2;
             }
         }
 
