@@ -6,8 +6,8 @@ using OBVEVO.Domain.Declension;
 using OBVEVO.Domain.Logs;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
-using OBVEVO.Data.ContactDS;
-using OBVEVO.Data.ManagerProcedureDS;
+using static OBVEVO.Data.ContactDS;
+using static OBVEVO.Data.ManagerProcedureDS;
 using OBVEVO.UIBase.Lookup;
 using OBVEVO.UIBase.Lookup.StandartLookup;
 using System;
@@ -37,7 +37,7 @@ namespace GARTARO.Data.CS.RegisterInfo.Contollers
                 {
                     string debtorName = model.DebtorName;
                     bool debtorSex = model.Sex;
-                    model.DebtorName = MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Dat, !debtorSex);
+                    model.DebtorName = GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(debtorName, Padezh.Dative, !debtorSex);
                 }
                 // No newspaper chosen yet, so it defaults to Kommersant with its fixed contact id.
                 if (model.NewspaperId == Guid.Empty)
@@ -56,7 +56,7 @@ namespace GARTARO.Data.CS.RegisterInfo.Contollers
 																IWin32Window owner = null)
 		{
 			LookupFilter[] filters = { LFilters.ContactsPress };
-			var settings = new LookupSettings(@"Выбор газеты", filters, TypeLookup.List);
+			var settings = new LookupSettings(@"Выбор газеты", filters, TypeLookup.Lookup);
 			var lookup = new FormLookup(settings);
 			if (lookup.ShowDialog(owner) == DialogResult.OK)
 			{
@@ -93,7 +93,7 @@ namespace GARTARO.Data.CS.RegisterInfo.Contollers
         {
             if (publication != null)
             {
-                ManagerProcedure managerProcedure = ManagerProcedureBO.GetByManProcId(publication.ManProcId);
+                ManagerProcedureDS managerProcedure = ManagerProcedureBO.GetByManProcId(publication.ManProcId);
                 ManagerProcedureRow manproc = managerProcedure.ManagerProcedure.FirstOrDefault();
             }
             DateTime? publicationDate;
@@ -112,18 +112,18 @@ namespace GARTARO.Data.CS.RegisterInfo.Contollers
 
         public static void AddToLogs(Guid manprocId, Guid userId = new Guid(), ManagerProcedureRow oldRow = null)
         {
-            ManagerProcedure managerProcedure = ManagerProcedureBO.GetByManProcId(manprocId);
+            ManagerProcedureDS managerProcedure = ManagerProcedureBO.GetByManProcId(manprocId);
             // Reads the current row after the update so the log holds the new values; oldRow, when
             // given, is logged as the previous state.
             ManagerProcedureRow manproc = managerProcedure.ManagerProcedure[0];
 
             if (oldRow == null)
             {
-                ActionLogController.TrySaveMassMediaPublicationInfoInDB(manprocId, userId, ActionType.Change, manproc);
+                ActionLogController.TrySaveMassMediaPublicationInfoInDB(manprocId, userId, ActionType.EditRecord, manproc);
             }
             else
             {
-                ActionLogController.TrySaveMassMediaPublicationInfoInDB(manprocId, userId, ActionType.Change, manproc, oldRow);
+                ActionLogController.TrySaveMassMediaPublicationInfoInDB(manprocId, userId, ActionType.EditRecord, manproc, oldRow);
             }
         }
 	}

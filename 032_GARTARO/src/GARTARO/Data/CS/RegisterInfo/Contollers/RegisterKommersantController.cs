@@ -2,15 +2,9 @@ using GARTARO.Data.CS.RegisterInfo.BO;
 using GARTARO.Data.CS.RegisterInfo.Forms;
 using GARTARO.Data.CS.RegisterInfo.Models;
 using GARTARO.Data.CS.RegisterInfo.Models.kommersant;
-using GARTARO.Data.CS.RegisterInfo.PG;
-using AutomationEFRSB.Core;
-using AutomationEFRSB.Core.Models.DB.MassMedia;
-using AutomationEFRSB.Core.Models.DB.Mode;
-using AutomationEFRSB.SRO.Kommersant;
 using Interop.Datamart;
 using OBVEVO.Data;
 using GALRIRIX.Common;
-using GALRIRIX.Common.Config.CfgFile.Keys;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -81,7 +75,7 @@ namespace GARTARO.Data.CS.RegisterInfo.Contollers
             // in.
             if (form.ShowDialog(owner) == DialogResult.OK && !string.IsNullOrEmpty(form.MassMediaPublicationModel.NewspaperNumber))
             {
-                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, manProcId, DMStatisticSections.MANUAL_OPERATION_PLACE_AD_IN_KOMMERSANT, null);
+                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, manProcId, DMStatisticSections.SaveKommersantSubmition, null);
             }
 
             form.OnSaveMassMedia -= OnSaveMassMediaForm;
