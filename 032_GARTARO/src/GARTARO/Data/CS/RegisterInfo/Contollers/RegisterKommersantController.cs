@@ -75,7 +75,7 @@ namespace GARTARO.Data.CS.RegisterInfo.Contollers
             // in.
             if (form.ShowDialog(owner) == DialogResult.OK && !string.IsNullOrEmpty(form.MassMediaPublicationModel.NewspaperNumber))
             {
-                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, manProcId, DMStatisticSections.MANUAL_OPERATION_PLACE_AD_IN_KOMMERSANT, null);
+                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, manProcId, DMStatisticSections.SaveKommersantSubmition, null);
             }
 
             form.OnSaveMassMedia -= OnSaveMassMediaForm;
