@@ -258,6 +258,11 @@ Partial Module DBCommon
         PropertyForAnaliz = 150
         OptDocs = 151
         OptItems = 152
+        ' r4f: the groups the EFRSB final report (032 ReportGeneration) values at the residual sum beside
+        ' Current, and at the assessed value falling back to the residual; no system row stands for them in
+        ' the schema, and their ids (from the value) collide with no EnumGuid.
+        Non_Current = 153
+        ItemNotInMassOnAssessedValue = 154
     End Enum
 
     ''' <summary>System groups of a citizen's property.</summary>

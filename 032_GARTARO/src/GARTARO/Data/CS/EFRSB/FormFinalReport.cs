@@ -142,7 +142,7 @@ namespace GARTARO.Data.CS.EFRSB
 					snils = StringUtils.ClearSnilsFormat(debtor.snils);
 				}
 
-				Interop.Datamart.DMStatisticSender.Instance.SendStatistic(inn, ogrn, snils, Interop.Datamart.DMStatisticSections.FinalReport_EFRSB);
+				Interop.Datamart.DMStatisticSender.Instance.SendStatistic(inn, ogrn, snils, Interop.Datamart.DMStatisticSections.OpenFinalEfrsbReport);
 			}
 		}
 

@@ -3,7 +3,6 @@ using OBVEVO.Common;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Data.BO.FA;
-using OBVEVO.Data.DB.DAO;
 using OBVEVO.Domain.ManagerProcedure;
 using GARTARO.Subsidiary.Data;
 using GARTARO.Subsidiary.Data.BO;
@@ -15,6 +14,7 @@ using System.Text;
 using System.Windows.Forms;
 using static OBVEVO.Data.CreditorRegistryDS;
 using static OBVEVO.Data.DBCommon;
+using ManagerProcedureBO = OBVEVO.Data.BO.ManagerProcedureBO;
 
 namespace GARTARO.Data.CS.EFRSB
 {
@@ -533,7 +533,7 @@ namespace GARTARO.Data.CS.EFRSB
                 balance.ItemTypeId = item.group_id;
                 // Cash and deposited funds report their item sum and no assessed value; every
                 // other group reports book and assessed prices.
-                if (balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Deposited) ||
+                if (balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.BankDepositeAccounts) ||
                             balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets))
                 {
                     balance.BalanceSum = item.item_sum;
@@ -547,12 +547,12 @@ namespace GARTARO.Data.CS.EFRSB
                 balance.IsExcluded = item.item_exclude;
                 // Sold and pledged amounts are reported only when their flag is set, otherwise 0.
                 balance.SoldSum = item.item_sold ? item.price_sold : 0;
-                balance.MortgageeSum = item.owned_by_mortgagee ? item.owned_by_price : 0;
+                balance.MortgageeSum = item.owned_by_mortgagee ? (double)item.owned_by_price : 0;
                 balance.Note = string.Empty;
                 if (balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Apartment) ||
-                    balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Realty) ||
-                    balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Land) ||
-                    balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Home))
+                    balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Здание_сооружение) ||
+                    balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Земельный_участок) ||
+                    balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Жилое))
                 {
                     // For real estate, the note joins the set parts in a fixed order (cadastral
                     // number, area, address, right), separated by " \n"; an area of 0 is omitted.
@@ -591,7 +591,7 @@ namespace GARTARO.Data.CS.EFRSB
                         balance.Note = note.ToString();
                     }
                 }
-                else if (balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.PassengerCars) ||
+                else if (balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Транспорт_легковой) ||
                          balance.ItemTypeId == DBCommon.GetGuid(DBCommon.SystemItemGroups.Vehicles))
                 {
                     if (!item.Ismade_yearNull())
@@ -853,7 +853,7 @@ namespace GARTARO.Data.CS.EFRSB
                         balance.ResidualSum = item.item_sum;
                     }
                 }
-                else if (balance.ItemTypeId == GetGuid(SystemItemGroups.Deposited))
+                else if (balance.ItemTypeId == GetGuid(SystemItemGroups.BankDepositeAccounts))
                 {
                     balance.ResidualSum = item.item_sum;
                 }
@@ -863,7 +863,7 @@ namespace GARTARO.Data.CS.EFRSB
                     balance.AssessedSum = item.price_estimation;
                 }
                 balance.SoldSum = item.item_sold ? item.price_sold : 0;
-                balance.MortgageeSum = item.owned_by_mortgagee ? item.owned_by_price : 0;
+                balance.MortgageeSum = item.owned_by_mortgagee ? (double)item.owned_by_price : 0;
             }
         }
 
@@ -1076,9 +1076,9 @@ namespace GARTARO.Data.CS.EFRSB
             else
             {
                 if (item.group_id == GetGuid(SystemItemGroups.Apartment) ||
-                    item.group_id == GetGuid(SystemItemGroups.Realty) ||
-                    item.group_id == GetGuid(SystemItemGroups.Land) ||
-                    item.group_id == GetGuid(SystemItemGroups.Home))
+                    item.group_id == GetGuid(SystemItemGroups.Здание_сооружение) ||
+                    item.group_id == GetGuid(SystemItemGroups.Земельный_участок) ||
+                    item.group_id == GetGuid(SystemItemGroups.Жилое))
                 {
                     if (!item.IsjsonNull())
                     {
@@ -1113,7 +1113,7 @@ namespace GARTARO.Data.CS.EFRSB
                         }
                     }
                 }
-                else if (item.group_id == GetGuid(SystemItemGroups.PassengerCars) ||
+                else if (item.group_id == GetGuid(SystemItemGroups.Транспорт_легковой) ||
                          item.group_id == GetGuid(SystemItemGroups.Vehicles))
                 {
                     if (!item.Ismade_yearNull())

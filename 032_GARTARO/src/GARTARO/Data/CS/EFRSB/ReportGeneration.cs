@@ -658,7 +658,7 @@ public class ReportGeneration
         // Without a finish model, or with status None, the planned FinishDate is shown. Otherwise
         // the resolution date is used first and the court date second. If neither is set, the text
         // is empty and no copy button appears.
-        if (managerProcedureFinishModel == null || managerProcedureFinishModel.ProcedureFinishStatus == ProcedureFinishStatus.None)
+        if (managerProcedureFinishModel == null || managerProcedureFinishModel.ProcedureFinishStatus == ProcedureFinishStatus.Active)
         {
             sb.AppendLine(GetStringDataTag(procedure.FinishDate.ToShortDateString(), "Procedure.FinishDate"));
         }
@@ -2496,7 +2496,7 @@ public class ReportGeneration
     private static string CourtActForBankruptcy(ProcedureInfo procedure, ManagerProcedureFinishModel? procedureFinish)
     {
         // With no finish model, or with status None, the section is left out completely.
-        if (procedureFinish == null || procedureFinish.ProcedureFinishStatus == ProcedureFinishStatus.None)
+        if (procedureFinish == null || procedureFinish.ProcedureFinishStatus == ProcedureFinishStatus.Active)
         {
             return string.Empty;
         }
