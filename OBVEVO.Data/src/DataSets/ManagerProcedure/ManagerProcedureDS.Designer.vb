@@ -2407,6 +2407,7 @@ Partial Public Class ManagerProcedureDS
         
         Public Property subsidiary() As String
             Get
+                If Me.IsNull(Me.tableManagerProcedure.subsidiaryColumn) Then Return String.Empty
                 Try 
                     Return CType(Me(Me.tableManagerProcedure.subsidiaryColumn),String)
                 Catch e As System.InvalidCastException
