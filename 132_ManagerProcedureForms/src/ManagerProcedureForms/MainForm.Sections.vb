@@ -90,7 +90,7 @@ Partial Public Class MainController
                 AddSupportReminder()
                 .MainForm.UpdateShowPacketRequestsState()
 
-                AppSession.Instance.SetEditSettings()
+                WorkspaceState.SetEditSettings()
                 ' Clearing this flag ends first-load mode. After that, a root section sets its
                 ' Enter flag only when the user comes from another root section.
                 .IsFirstLoading = False
