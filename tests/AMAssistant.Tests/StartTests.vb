@@ -79,7 +79,7 @@ Public Class StartTests
                     Assert.Contains("WindowsFormsIntegration", output.Result)
                     Return
                 End If
-                Dim title = New ManagerProcedureForms.LoginForm3().Text
+                Dim title = LoginTitle()
                 Dim shown = False
                 For i = 1 To 120
                     If program.HasExited Then Exit For
@@ -92,6 +92,12 @@ Public Class StartTests
             End Try
         End Using
     End Sub
+
+    ''' <summary>The login form's title; apart, so that Mono compiles the test without loading LoginForm3.</summary>
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Shared Function LoginTitle() As String
+        Return New ManagerProcedureForms.LoginForm3().Text
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Execute("postgres", "DROP DATABASE IF EXISTS " & _database & " WITH (FORCE)")
