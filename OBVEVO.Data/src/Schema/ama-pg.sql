@@ -2003,3 +2003,14 @@ ALTER TABLE Manager ALTER COLUMN foto_image TYPE bytea USING foto_image::bytea;
 
 -- r3g: the previous repayment record a repayment follows (032 CreditorClaimHistoryMapper, BuildingMassRepaymentBO)
 ALTER TABLE CreditorClaimHistory ADD COLUMN IF NOT EXISTS prev_id uuid;
+
+-- r4x: the procedure import (104 ImportProcedureController) links imported registry rows and pledges in order
+-- (prev_id, next_id), sets the importing user as author of accounts and item groups, and gives a debtor's
+-- account a new sync_id.
+ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS prev_id uuid;
+ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS next_id uuid;
+ALTER TABLE CreditorClaimPawn ADD COLUMN IF NOT EXISTS prev_id uuid;
+ALTER TABLE CreditorClaimPawn ADD COLUMN IF NOT EXISTS next_id uuid;
+ALTER TABLE Account ADD COLUMN IF NOT EXISTS author uuid;
+ALTER TABLE ItemGroup ADD COLUMN IF NOT EXISTS author uuid;
+ALTER TABLE DeptorAccount ADD COLUMN IF NOT EXISTS sync_id uuid;

@@ -286,6 +286,20 @@ Partial Public Class AccountDS
         Private columntransaction_date As System.Data.DataColumn
         
         Private columntransaction_type As System.Data.DataColumn
+        Private column_oldTransactionId As System.Data.DataColumn
+        Private column_newTransactionId As System.Data.DataColumn
+
+        Public ReadOnly Property _newTransactionIdColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_newTransactionId
+            End Get
+        End Property
+
+        Public ReadOnly Property _oldTransactionIdColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_oldTransactionId
+            End Get
+        End Property
         
         Public Sub New()
             MyBase.New()
@@ -609,6 +623,8 @@ Partial Public Class AccountDS
             Me.columnsubcategory = Me.Columns("subcategory")
             Me.columntransaction_date = Me.Columns("transaction_date")
             Me.columntransaction_type = Me.Columns("transaction_type")
+            Me.column_oldTransactionId = Me.Columns("_oldTransactionId")
+            Me.column_newTransactionId = Me.Columns("_newTransactionId")
         End Sub
         
         Private Sub InitClass()
@@ -674,6 +690,10 @@ Partial Public Class AccountDS
             Me.Columns.Add(Me.columntransaction_date)
             Me.columntransaction_type = New System.Data.DataColumn("transaction_type", GetType(Integer), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columntransaction_type)
+            Me.column_oldTransactionId = New System.Data.DataColumn("_oldTransactionId", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_oldTransactionId)
+            Me.column_newTransactionId = New System.Data.DataColumn("_newTransactionId", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_newTransactionId)
             Me.Constraints.Add(New System.Data.UniqueConstraint("AccountTransaction_PK", New System.Data.DataColumn() {Me.columntransaction_id}, true))
             Me.columntransaction_id.AllowDBNull = false
             Me.columntransaction_id.Unique = true
@@ -1373,6 +1393,46 @@ Partial Public Class AccountDS
         Public Sub Settransaction_typeNull()
             Me(Me.tableAccountTransaction.transaction_typeColumn) = System.Convert.DBNull
         End Sub
+        Public Property _oldTransactionId() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccountTransaction._oldTransactionIdColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccountTransaction._oldTransactionIdColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_oldTransactionIdNull() As Boolean
+            Return Me.IsNull(Me.tableAccountTransaction._oldTransactionIdColumn)
+        End Function
+        
+        Public Sub Set_oldTransactionIdNull()
+            Me(Me.tableAccountTransaction._oldTransactionIdColumn) = System.Convert.DBNull
+        End Sub
+        Public Property _newTransactionId() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccountTransaction._newTransactionIdColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccountTransaction._newTransactionIdColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_newTransactionIdNull() As Boolean
+            Return Me.IsNull(Me.tableAccountTransaction._newTransactionIdColumn)
+        End Function
+        
+        Public Sub Set_newTransactionIdNull()
+            Me(Me.tableAccountTransaction._newTransactionIdColumn) = System.Convert.DBNull
+        End Sub
     End Class
     
     <System.Diagnostics.DebuggerStepThrough()>  _
@@ -1424,6 +1484,13 @@ Partial Public Class AccountDS
         Private columnnotes As System.Data.DataColumn
         
         Private columnundistributed As System.Data.DataColumn
+        Private columnauthor As System.Data.DataColumn
+
+        Public ReadOnly Property authorColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnauthor
+            End Get
+        End Property
         
         Public Sub New()
             MyBase.New()
@@ -1558,6 +1625,7 @@ Partial Public Class AccountDS
             Me.columnmanproc_id = Me.Columns("manproc_id")
             Me.columnnotes = Me.Columns("notes")
             Me.columnundistributed = Me.Columns("undistributed")
+            Me.columnauthor = Me.Columns("author")
         End Sub
         
         Private Sub InitClass()
@@ -1579,6 +1647,8 @@ Partial Public Class AccountDS
             Me.Columns.Add(Me.columnnotes)
             Me.columnundistributed = New System.Data.DataColumn("undistributed", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnundistributed)
+            Me.columnauthor = New System.Data.DataColumn("author", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnauthor)
         End Sub
         
         Public Function NewAccountRow() As AccountRow
@@ -1825,6 +1895,26 @@ Partial Public Class AccountDS
         Public Sub SetundistributedNull()
             Me(Me.tableAccount.undistributedColumn) = System.Convert.DBNull
         End Sub
+        Public Property author() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccount.authorColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccount.authorColumn) = value
+            End Set
+        End Property
+        
+        Public Function IsauthorNull() As Boolean
+            Return Me.IsNull(Me.tableAccount.authorColumn)
+        End Function
+        
+        Public Sub SetauthorNull()
+            Me(Me.tableAccount.authorColumn) = System.Convert.DBNull
+        End Sub
     End Class
     
     <System.Diagnostics.DebuggerStepThrough()>  _
@@ -1870,6 +1960,13 @@ Partial Public Class AccountDS
         Private columnname_outcome As System.Data.DataColumn
         
         Private columnname_read As System.Data.DataColumn
+        Private columncategory_type As System.Data.DataColumn
+
+        Public ReadOnly Property category_typeColumn() As System.Data.DataColumn
+            Get
+                Return Me.columncategory_type
+            End Get
+        End Property
         
         Public Sub New()
             MyBase.New()
@@ -1983,6 +2080,7 @@ Partial Public Class AccountDS
             Me.columnname_income = Me.Columns("name_income")
             Me.columnname_outcome = Me.Columns("name_outcome")
             Me.columnname_read = Me.Columns("name_read")
+            Me.columncategory_type = Me.Columns("category_type")
         End Sub
         
         Private Sub InitClass()
@@ -1998,6 +2096,8 @@ Partial Public Class AccountDS
             Me.Columns.Add(Me.columnname_read)
             Me.columnname_outcome = New System.Data.DataColumn("name_outcome", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnname_outcome)
+            Me.columncategory_type = New System.Data.DataColumn("category_type", GetType(String), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columncategory_type)
         End Sub
         
         Public Function NewAccountCategoryRow() As AccountCategoryRow
@@ -2179,6 +2279,26 @@ Partial Public Class AccountDS
         
         Public Sub Setname_readNull()
             Me(Me.tableAccountCategory.name_readColumn) = System.Convert.DBNull
+        End Sub
+        Public Property category_type() As String
+            Get
+                Try 
+                    Return CType(Me(Me.tableAccountCategory.category_typeColumn),String)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableAccountCategory.category_typeColumn) = value
+            End Set
+        End Property
+        
+        Public Function Iscategory_typeNull() As Boolean
+            Return Me.IsNull(Me.tableAccountCategory.category_typeColumn)
+        End Function
+        
+        Public Sub Setcategory_typeNull()
+            Me(Me.tableAccountCategory.category_typeColumn) = System.Convert.DBNull
         End Sub
     End Class
     

@@ -329,6 +329,34 @@ Partial Public Class CreditorRegistryDS
         Private columnroot_id As System.Data.DataColumn
         
         Private columnsave_changed_date As System.Data.DataColumn
+        Private column_old_id As System.Data.DataColumn
+        Private column_new_id As System.Data.DataColumn
+        Private columnprev_id As System.Data.DataColumn
+        Private columnnext_id As System.Data.DataColumn
+
+        Public ReadOnly Property next_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnnext_id
+            End Get
+        End Property
+
+        Public ReadOnly Property prev_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnprev_id
+            End Get
+        End Property
+
+        Public ReadOnly Property _new_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_new_id
+            End Get
+        End Property
+
+        Public ReadOnly Property _old_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_old_id
+            End Get
+        End Property
         
         Public Sub New()
             MyBase.New()
@@ -719,6 +747,10 @@ Partial Public Class CreditorRegistryDS
             Me.columnrequisites = Me.Columns("requisites")
             Me.columnroot_id = Me.Columns("root_id")
             Me.columnsave_changed_date = Me.Columns("save_changed_date")
+            Me.column_old_id = Me.Columns("_old_id")
+            Me.column_new_id = Me.Columns("_new_id")
+            Me.columnprev_id = Me.Columns("prev_id")
+            Me.columnnext_id = Me.Columns("next_id")
         End Sub
         
         Private Sub InitClass()
@@ -802,6 +834,14 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.columnroot_id)
             Me.columnsave_changed_date = New System.Data.DataColumn("save_changed_date", GetType(Date), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsave_changed_date)
+            Me.column_old_id = New System.Data.DataColumn("_old_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_old_id)
+            Me.column_new_id = New System.Data.DataColumn("_new_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_new_id)
+            Me.columnprev_id = New System.Data.DataColumn("prev_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnprev_id)
+            Me.columnnext_id = New System.Data.DataColumn("next_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnnext_id)
             Me.Constraints.Add(New System.Data.UniqueConstraint("CreditorRegistry_PK", New System.Data.DataColumn() {Me.columnregistry_id}, true))
             Me.columnregistry_id.AllowDBNull = false
             Me.columnregistry_id.Unique = true
@@ -1690,6 +1730,86 @@ Partial Public Class CreditorRegistryDS
         Public Sub Setsave_changed_dateNull()
             Me(Me.tableCreditorRegistry.save_changed_dateColumn) = System.Convert.DBNull
         End Sub
+        Public Property _old_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorRegistry._old_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorRegistry._old_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_old_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorRegistry._old_idColumn)
+        End Function
+        
+        Public Sub Set_old_idNull()
+            Me(Me.tableCreditorRegistry._old_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Property _new_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorRegistry._new_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorRegistry._new_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_new_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorRegistry._new_idColumn)
+        End Function
+        
+        Public Sub Set_new_idNull()
+            Me(Me.tableCreditorRegistry._new_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Property prev_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorRegistry.prev_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorRegistry.prev_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Isprev_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorRegistry.prev_idColumn)
+        End Function
+        
+        Public Sub Setprev_idNull()
+            Me(Me.tableCreditorRegistry.prev_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Property next_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorRegistry.next_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorRegistry.next_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Isnext_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorRegistry.next_idColumn)
+        End Function
+        
+        Public Sub Setnext_idNull()
+            Me(Me.tableCreditorRegistry.next_idColumn) = System.Convert.DBNull
+        End Sub
     End Class
     
     <System.Diagnostics.DebuggerStepThrough()>  _
@@ -1907,6 +2027,20 @@ Partial Public Class CreditorRegistryDS
         Private columntransaction_id As System.Data.DataColumn
         
         Private columnvotcommon_guid As System.Data.DataColumn
+        Private column_old_id As System.Data.DataColumn
+        Private column_new_id As System.Data.DataColumn
+
+        Public ReadOnly Property _new_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_new_id
+            End Get
+        End Property
+
+        Public ReadOnly Property _old_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_old_id
+            End Get
+        End Property
         
         Public Sub New()
             MyBase.New()
@@ -2718,6 +2852,8 @@ Partial Public Class CreditorRegistryDS
             Me.columnstatus = Me.Columns("status")
             Me.columntransaction_id = Me.Columns("transaction_id")
             Me.columnvotcommon_guid = Me.Columns("votcommon_guid")
+            Me.column_old_id = Me.Columns("_old_id")
+            Me.column_new_id = Me.Columns("_new_id")
         End Sub
         
         Private Sub InitClass()
@@ -2905,6 +3041,10 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.columntransaction_id)
             Me.columnvotcommon_guid = New System.Data.DataColumn("votcommon_guid", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnvotcommon_guid)
+            Me.column_old_id = New System.Data.DataColumn("_old_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_old_id)
+            Me.column_new_id = New System.Data.DataColumn("_new_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_new_id)
             Me.Constraints.Add(New System.Data.UniqueConstraint("CreditorClaim_PK", New System.Data.DataColumn() {Me.columnclaim_id}, true))
             Me.columnclaim_id.AllowDBNull = false
             Me.columnclaim_id.Unique = true
@@ -4885,6 +5025,46 @@ Partial Public Class CreditorRegistryDS
         Public Sub Setvotcommon_guidNull()
             Me(Me.tableCreditorClaim.votcommon_guidColumn) = System.Convert.DBNull
         End Sub
+        Public Property _old_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorClaim._old_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorClaim._old_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_old_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorClaim._old_idColumn)
+        End Function
+        
+        Public Sub Set_old_idNull()
+            Me(Me.tableCreditorClaim._old_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Property _new_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorClaim._new_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorClaim._new_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_new_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorClaim._new_idColumn)
+        End Function
+        
+        Public Sub Set_new_idNull()
+            Me(Me.tableCreditorClaim._new_idColumn) = System.Convert.DBNull
+        End Sub
     End Class
     
     <System.Diagnostics.DebuggerStepThrough()>  _
@@ -4974,6 +5154,20 @@ Partial Public Class CreditorRegistryDS
         Private columnsum_paid As System.Data.DataColumn
         
         Private columnsum_rest As System.Data.DataColumn
+        Private column_old_id As System.Data.DataColumn
+        Private column_new_id As System.Data.DataColumn
+
+        Public ReadOnly Property _new_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_new_id
+            End Get
+        End Property
+
+        Public ReadOnly Property _old_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_old_id
+            End Get
+        End Property
         
         Public Sub New()
             MyBase.New()
@@ -5272,6 +5466,8 @@ Partial Public Class CreditorRegistryDS
             Me.columnroot_id = Me.Columns("root_id")
             Me.columnsum_paid = Me.Columns("sum_paid")
             Me.columnsum_rest = Me.Columns("sum_rest")
+            Me.column_old_id = Me.Columns("_old_id")
+            Me.column_new_id = Me.Columns("_new_id")
         End Sub
         
         Private Sub InitClass()
@@ -5331,6 +5527,10 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.columnsum_rest)
             Me.columnprev_id = New System.Data.DataColumn("prev_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnprev_id)
+            Me.column_old_id = New System.Data.DataColumn("_old_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_old_id)
+            Me.column_new_id = New System.Data.DataColumn("_new_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_new_id)
             Me.Constraints.Add(New System.Data.UniqueConstraint("CreditorClaimHistory_PK", New System.Data.DataColumn() {Me.columnhist_id}, true))
             Me.columnhist_id.AllowDBNull = false
             Me.columnhist_id.Unique = true
@@ -5967,6 +6167,46 @@ Partial Public Class CreditorRegistryDS
         Public Sub Setsum_restNull()
             Me(Me.tableCreditorClaimHistory.sum_restColumn) = System.Convert.DBNull
         End Sub
+        Public Property _old_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorClaimHistory._old_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorClaimHistory._old_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_old_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorClaimHistory._old_idColumn)
+        End Function
+        
+        Public Sub Set_old_idNull()
+            Me(Me.tableCreditorClaimHistory._old_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Property _new_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorClaimHistory._new_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorClaimHistory._new_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_new_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorClaimHistory._new_idColumn)
+        End Function
+        
+        Public Sub Set_new_idNull()
+            Me(Me.tableCreditorClaimHistory._new_idColumn) = System.Convert.DBNull
+        End Sub
     End Class
     
     <System.Diagnostics.DebuggerStepThrough()>  _
@@ -6024,6 +6264,34 @@ Partial Public Class CreditorRegistryDS
         Private columnpawn_sum As System.Data.DataColumn
         
         Private columnroot_id As System.Data.DataColumn
+        Private column_old_id As System.Data.DataColumn
+        Private column_new_id As System.Data.DataColumn
+        Private columnprev_id As System.Data.DataColumn
+        Private columnnext_id As System.Data.DataColumn
+
+        Public ReadOnly Property next_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnnext_id
+            End Get
+        End Property
+
+        Public ReadOnly Property prev_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnprev_id
+            End Get
+        End Property
+
+        Public ReadOnly Property _new_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_new_id
+            End Get
+        End Property
+
+        Public ReadOnly Property _old_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_old_id
+            End Get
+        End Property
         
         Public Sub New()
             MyBase.New()
@@ -6179,6 +6447,10 @@ Partial Public Class CreditorRegistryDS
             Me.columnpawn_id = Me.Columns("pawn_id")
             Me.columnpawn_sum = Me.Columns("pawn_sum")
             Me.columnroot_id = Me.Columns("root_id")
+            Me.column_old_id = Me.Columns("_old_id")
+            Me.column_new_id = Me.Columns("_new_id")
+            Me.columnprev_id = Me.Columns("prev_id")
+            Me.columnnext_id = Me.Columns("next_id")
         End Sub
         
         Private Sub InitClass()
@@ -6206,6 +6478,14 @@ Partial Public Class CreditorRegistryDS
             Me.Columns.Add(Me.columnpawn_sum)
             Me.columnroot_id = New System.Data.DataColumn("root_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnroot_id)
+            Me.column_old_id = New System.Data.DataColumn("_old_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_old_id)
+            Me.column_new_id = New System.Data.DataColumn("_new_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_new_id)
+            Me.columnprev_id = New System.Data.DataColumn("prev_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnprev_id)
+            Me.columnnext_id = New System.Data.DataColumn("next_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnnext_id)
         End Sub
         
         Public Function NewCreditorClaimPawnRow() As CreditorClaimPawnRow
@@ -6514,6 +6794,86 @@ Partial Public Class CreditorRegistryDS
         
         Public Sub Setroot_idNull()
             Me(Me.tableCreditorClaimPawn.root_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Property _old_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorClaimPawn._old_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorClaimPawn._old_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_old_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorClaimPawn._old_idColumn)
+        End Function
+        
+        Public Sub Set_old_idNull()
+            Me(Me.tableCreditorClaimPawn._old_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Property _new_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorClaimPawn._new_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorClaimPawn._new_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_new_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorClaimPawn._new_idColumn)
+        End Function
+        
+        Public Sub Set_new_idNull()
+            Me(Me.tableCreditorClaimPawn._new_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Property prev_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorClaimPawn.prev_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorClaimPawn.prev_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Isprev_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorClaimPawn.prev_idColumn)
+        End Function
+        
+        Public Sub Setprev_idNull()
+            Me(Me.tableCreditorClaimPawn.prev_idColumn) = System.Convert.DBNull
+        End Sub
+        Public Property next_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableCreditorClaimPawn.next_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableCreditorClaimPawn.next_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Isnext_idNull() As Boolean
+            Return Me.IsNull(Me.tableCreditorClaimPawn.next_idColumn)
+        End Function
+        
+        Public Sub Setnext_idNull()
+            Me(Me.tableCreditorClaimPawn.next_idColumn) = System.Convert.DBNull
         End Sub
     End Class
     

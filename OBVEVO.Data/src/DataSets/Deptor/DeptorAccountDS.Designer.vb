@@ -220,6 +220,13 @@ Partial Public Class DeptorAccountDS
         Private columnmain_account As System.Data.DataColumn
         
         Private columnaccount_is_main As System.Data.DataColumn
+        Private columnsync_id As System.Data.DataColumn
+
+        Public ReadOnly Property sync_idColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnsync_id
+            End Get
+        End Property
         
         Public Sub New()
             MyBase.New()
@@ -512,6 +519,7 @@ Partial Public Class DeptorAccountDS
             Me.columnobject_type = Me.Columns("object_type")
             Me.columnmain_account = Me.Columns("main_account")
             Me.columnaccount_is_main = Me.Columns("account_is_main")
+            Me.columnsync_id = Me.Columns("sync_id")
         End Sub
         
         Private Sub InitClass()
@@ -571,6 +579,8 @@ Partial Public Class DeptorAccountDS
             Me.Columns.Add(Me.columnmain_account)
             Me.columnaccount_is_main = New System.Data.DataColumn("account_is_main", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnaccount_is_main)
+            Me.columnsync_id = New System.Data.DataColumn("sync_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnsync_id)
         End Sub
         
         Public Function NewDeptorAccountRow() As DeptorAccountRow
@@ -1215,6 +1225,26 @@ Partial Public Class DeptorAccountDS
         
         Public Sub Setaccount_is_mainNull()
             Me(Me.tableDeptorAccount.account_is_mainColumn) = System.Convert.DBNull
+        End Sub
+        Public Property sync_id() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableDeptorAccount.sync_idColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableDeptorAccount.sync_idColumn) = value
+            End Set
+        End Property
+        
+        Public Function Issync_idNull() As Boolean
+            Return Me.IsNull(Me.tableDeptorAccount.sync_idColumn)
+        End Function
+        
+        Public Sub Setsync_idNull()
+            Me(Me.tableDeptorAccount.sync_idColumn) = System.Convert.DBNull
         End Sub
     End Class
     

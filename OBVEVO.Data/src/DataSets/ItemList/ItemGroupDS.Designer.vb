@@ -188,6 +188,13 @@ Partial Public Class ItemGroupDS
         Private columnreport_order_by As System.Data.DataColumn
         
         Private columnshowall As System.Data.DataColumn
+        Private columnauthor As System.Data.DataColumn
+
+        Public ReadOnly Property authorColumn() As System.Data.DataColumn
+            Get
+                Return Me.columnauthor
+            End Get
+        End Property
         
         Public Sub New()
             MyBase.New()
@@ -343,6 +350,7 @@ Partial Public Class ItemGroupDS
             Me.columnparent_group_id = Me.Columns("parent_group_id")
             Me.columnreport_order_by = Me.Columns("report_order_by")
             Me.columnshowall = Me.Columns("showall")
+            Me.columnauthor = Me.Columns("author")
         End Sub
         
         Private Sub InitClass()
@@ -370,6 +378,8 @@ Partial Public Class ItemGroupDS
             Me.Columns.Add(Me.columnreport_order_by)
             Me.columnshowall = New System.Data.DataColumn("showall", GetType(Boolean), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnshowall)
+            Me.columnauthor = New System.Data.DataColumn("author", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.columnauthor)
         End Sub
         
         Public Function NewItemGroupRow() As ItemGroupRow
@@ -678,6 +688,26 @@ Partial Public Class ItemGroupDS
         
         Public Sub SetshowallNull()
             Me(Me.tableItemGroup.showallColumn) = System.Convert.DBNull
+        End Sub
+        Public Property author() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableItemGroup.authorColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableItemGroup.authorColumn) = value
+            End Set
+        End Property
+        
+        Public Function IsauthorNull() As Boolean
+            Return Me.IsNull(Me.tableItemGroup.authorColumn)
+        End Function
+        
+        Public Sub SetauthorNull()
+            Me(Me.tableItemGroup.authorColumn) = System.Convert.DBNull
         End Sub
     End Class
     

@@ -282,6 +282,20 @@ Partial Public Class ItemListDS
         Private columnwrite_off_date As System.Data.DataColumn
         
         Private columnwrite_off_reason As System.Data.DataColumn
+        Private column_oldItemId As System.Data.DataColumn
+        Private column_newItemId As System.Data.DataColumn
+
+        Public ReadOnly Property _newItemIdColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_newItemId
+            End Get
+        End Property
+
+        Public ReadOnly Property _oldItemIdColumn() As System.Data.DataColumn
+            Get
+                Return Me.column_oldItemId
+            End Get
+        End Property
         
         Public Sub New()
             MyBase.New()
@@ -829,6 +843,8 @@ Partial Public Class ItemListDS
             Me.columnvaluta = Me.Columns("valuta")
             Me.columnwrite_off_date = Me.Columns("write_off_date")
             Me.columnwrite_off_reason = Me.Columns("write_off_reason")
+            Me.column_oldItemId = Me.Columns("_oldItemId")
+            Me.column_newItemId = Me.Columns("_newItemId")
         End Sub
         
         Private Sub InitClass()
@@ -950,6 +966,10 @@ Partial Public Class ItemListDS
             Me.Columns.Add(Me.columnwrite_off_date)
             Me.columnwrite_off_reason = New System.Data.DataColumn("write_off_reason", GetType(String), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnwrite_off_reason)
+            Me.column_oldItemId = New System.Data.DataColumn("_oldItemId", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_oldItemId)
+            Me.column_newItemId = New System.Data.DataColumn("_newItemId", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
+            Me.Columns.Add(Me.column_newItemId)
             Me.Constraints.Add(New System.Data.UniqueConstraint("ItemList_PK", New System.Data.DataColumn() {Me.columnitem_id, Me.columnmanproc_id, Me.columngroup_id}, true))
             Me.columnitem_id.AllowDBNull = false
             Me.columnmanproc_id.AllowDBNull = false
@@ -2213,6 +2233,46 @@ Partial Public Class ItemListDS
         
         Public Sub Setwrite_off_reasonNull()
             Me(Me.tableItemList.write_off_reasonColumn) = System.Convert.DBNull
+        End Sub
+        Public Property _oldItemId() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableItemList._oldItemIdColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableItemList._oldItemIdColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_oldItemIdNull() As Boolean
+            Return Me.IsNull(Me.tableItemList._oldItemIdColumn)
+        End Function
+        
+        Public Sub Set_oldItemIdNull()
+            Me(Me.tableItemList._oldItemIdColumn) = System.Convert.DBNull
+        End Sub
+        Public Property _newItemId() As System.Guid
+            Get
+                Try 
+                    Return CType(Me(Me.tableItemList._newItemIdColumn),System.Guid)
+                Catch e As System.InvalidCastException
+                    Throw New System.Data.StrongTypingException("StrongTyping_CananotAccessDBNull", e)
+                End Try
+            End Get
+            Set
+                Me(Me.tableItemList._newItemIdColumn) = value
+            End Set
+        End Property
+        
+        Public Function Is_newItemIdNull() As Boolean
+            Return Me.IsNull(Me.tableItemList._newItemIdColumn)
+        End Function
+        
+        Public Sub Set_newItemIdNull()
+            Me(Me.tableItemList._newItemIdColumn) = System.Convert.DBNull
         End Sub
     End Class
     
