@@ -1143,7 +1143,7 @@ Namespace OBVEVO.Interop.Controllers
 
 			If (importProcedureSetting.ImportMassa AndAlso importProcedureSetting.ImportCurrentCreditorRegistry) Then
 				' Item–claim links are imported only when the procedure type allows them.
-				If OBVEVO.Data.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(manprocRow.procedure_id, Nothing) Then
+				If GARTARO.Data.CS.ItemListCreditorClaim.Controllers.ItemListCreditorClaimController.CheckAvailableForThisProcedure(manprocRow.procedure_id) Then
 					For Each item As OBVEVO.Data.ItemListCreditorClaimDS.ItemListCreditorClaimTableRow In importProcedureData.ItemListCreditorClaimDS.ItemListCreditorClaimTable.ToArray
 						Dim newItemRow = importProcedureData.ItemListDS.ItemList.FirstOrDefault(Function(row) row._oldItemId = item.item_id)
 						Dim newClaimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row) row._old_id = item.claim_id)
@@ -1235,8 +1235,8 @@ Namespace OBVEVO.Interop.Controllers
 			Dim newContactIdMassive As Guid()
 
 			If importProcedureData.DeclensionDictionary.Any() Then
-				Dim daoPerson As INameDeclensionDAO(Of GARTARO.Domain.Declension.DeclensionFIOInfo) = DeclensionDAOFactory.CreateForPerson(OBVEVO.Data.DB.g_Connection)
-				For Each keyValue As KeyValuePair(Of Guid, GARTARO.Domain.Declension.DeclensionFIOInfo) In importProcedureData.DeclensionDictionary
+				Dim daoPerson As INameDeclensionDAO(Of OBVEVO.Domain.Declension.DeclensionFIOInfo) = DeclensionDAOFactory.CreateForPerson(OBVEVO.Data.DB.g_Connection)
+				For Each keyValue As KeyValuePair(Of Guid, OBVEVO.Domain.Declension.DeclensionFIOInfo) In importProcedureData.DeclensionDictionary
 					daoPerson.AddOrUpdate(keyValue.Value, keyValue.Key, tr)
 				Next
 			End If

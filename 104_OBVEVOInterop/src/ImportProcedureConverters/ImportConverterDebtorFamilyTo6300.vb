@@ -283,20 +283,20 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
                 ' A parsed divorce date wins. The shared certificate fields then go into a divorce
                 ' certificate, and no marriage certificate is made even if a marriage date exists.
                 If divoceDate.HasValue Then
-                    Dim cerDivorce = New Domain.PassportDocument.CertificateInfo(Domain.PassportDocument.CertificateType.DivorceCertificate)
+                    Dim cerDivorce = New Domain.PassportDocument.CertificateInfo(Domain.PassportDocument.CertificateType.Divorce)
                     cerDivorce.Date = divoceDate
                     cerDivorce.Serial = spouse6200.CertificateSerial
                     cerDivorce.Number = spouse6200.CertificateNumber
                     cerDivorce.GivenBy = spouse6200.CertificateIssued
                     row.relationship = Domain.PublicLegalEntity.Relationship.FormerSpouse
-                    certificates.Add(Domain.PassportDocument.CertificateType.DivorceCertificate, cerDivorce)
+                    certificates.Add(Domain.PassportDocument.CertificateType.Divorce, cerDivorce)
                 ElseIf marriageDate.HasValue OrElse hasMarriageCertificate Then
-                    Dim cerMarriage = New Domain.PassportDocument.CertificateInfo(Domain.PassportDocument.CertificateType.MarriageCertificate)
+                    Dim cerMarriage = New Domain.PassportDocument.CertificateInfo(Domain.PassportDocument.CertificateType.Marriage)
                     cerMarriage.Date = marriageDate
                     cerMarriage.Serial = spouse6200.CertificateSerial
                     cerMarriage.Number = spouse6200.CertificateNumber
                     cerMarriage.GivenBy = spouse6200.CertificateIssued
-                    certificates.Add(Domain.PassportDocument.CertificateType.MarriageCertificate, cerMarriage)
+                    certificates.Add(Domain.PassportDocument.CertificateType.Marriage, cerMarriage)
                 End If
 
 
@@ -333,7 +333,7 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
 
             'Данные о смертиметятся в виде сертификата в Certificates
             If IsSpouseHasDeathCertificate(spouse6200) Then
-                Dim cerDeath = New Domain.PassportDocument.CertificateInfo(Domain.PassportDocument.CertificateType.DeathCertificate)
+                Dim cerDeath = New Domain.PassportDocument.CertificateInfo(Domain.PassportDocument.CertificateType.DeathSpouse)
                 cerDeath.Date = spouse6200.DeathDataEntry.DeathDate
                 ' A blank document name keeps whatever Name the CertificateInfo constructor set.
                 If Not String.IsNullOrWhiteSpace(spouse6200.DeathDataEntry.Document) Then
@@ -342,7 +342,7 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
                 cerDeath.Serial = spouse6200.DeathDataEntry.Series
                 cerDeath.Number = spouse6200.DeathDataEntry.Number
                 cerDeath.GivenBy = spouse6200.DeathDataEntry.Given
-                certificates.Add(Domain.PassportDocument.CertificateType.DeathCertificate, cerDeath)
+                certificates.Add(Domain.PassportDocument.CertificateType.DeathSpouse, cerDeath)
             End If
             ' Written even when empty. The dictionary holds at most one divorce or marriage
             ' certificate plus one death certificate.

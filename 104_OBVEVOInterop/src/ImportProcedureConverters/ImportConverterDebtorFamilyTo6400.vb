@@ -51,7 +51,7 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
 
                     Dim dependentAdapter As New DependentAdapter(debtorRow.DebtorId)
 
-                    For Each dependent In debtorDependents
+                    For Each dependent As Domain.DebtorFamily.Dependent.Dependent In debtorDependents
                         Dim dependentModel As DebtorFamilyModel = dependentAdapter.MapFromDependent(dependent, Nothing)
                         debtorFamilyList.Add(dependentModel)
                     Next

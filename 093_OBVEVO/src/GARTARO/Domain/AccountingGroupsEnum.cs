@@ -36,5 +36,11 @@ namespace GARTARO.Domain
         /// Средства в управлении должников
         /// </summary>
         Makings = 4,
+
+        // r4x: the default accounts a procedure import adds when no transactions are imported
+        // (104 ImportProcedureController.AddDefaultDataIfNotExist); values not in the sources.
+        AccountSpecialExpenses = 5,
+        AccountDepositary = 6,
+        AccountNsi = 7,
     }
 }

@@ -5,14 +5,14 @@ Imports System.Collections.Generic
 Imports System.Linq
 
 Namespace App.CreditorImport
-Friend Module ContactFinder
+Public Module ContactFinder
 #Region "public extensions"
     ''' <summary>
     ''' Finds an existing row in the table that represents the same contact as findContact. Only
     ''' rows of the same type_id are considered. The first match in table order wins, and Nothing is
     ''' returned when there is none.
     ''' </summary>
-    Friend Function FindMatchingContact(ByVal table As ContactDS.ContactDataTable, ByVal findContact As ContactDS.ContactRow) As ContactDS.ContactRow
+    Public Function FindMatchingContact(ByVal table As ContactDS.ContactDataTable, ByVal findContact As ContactDS.ContactRow) As ContactDS.ContactRow
         Dim result As ContactDS.ContactRow = Nothing
         ' Materialised once, so each FirstOrDefault scans the same fixed array.
         Dim candidates As IEnumerable(Of ContactDS.ContactRow) = table.Where(Function(row As ContactDS.ContactRow)
@@ -49,7 +49,7 @@ Friend Module ContactFinder
     ''' <summary>
     ''' Indexes commitments by their name, trimmed and lowercased with the current culture.
     ''' </summary>
-    Friend Function BuildCommitmentIndex(ByVal table As CommitmentDS.CommitmentDataTable) As Dictionary(Of String, CommitmentDS.CommitmentRow)
+    Public Function BuildCommitmentIndex(ByVal table As CommitmentDS.CommitmentDataTable) As Dictionary(Of String, CommitmentDS.CommitmentRow)
         Dim dictionary As New Dictionary(Of String, CommitmentDS.CommitmentRow)
         Dim row As CommitmentDS.CommitmentRow
         For Each row In table
