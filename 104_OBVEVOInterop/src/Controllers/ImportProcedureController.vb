@@ -799,6 +799,7 @@ Namespace OBVEVO.Interop.Controllers
 						item.Delete()
 					Else
 						item.registry_id = registry.registry_id
+						item.manproc_id = registry.manproc_id
 						If item.root_id = item._old_id Then
 							item.root_id = item.claim_id
 						Else
