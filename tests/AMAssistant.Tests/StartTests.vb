@@ -1,11 +1,10 @@
 Imports System.Diagnostics
 Imports System.IO
-Imports System.Threading
 Imports Npgsql
 
 ''' <summary>
 ''' The program as the README starts it: "AM Assistant.exe" under Mono, with a settings.config that points at a
-''' PostgreSQL database made from the schema (server from AMA_TEST_PG*), on the X display the tests run under.
+''' PostgreSQL database made from the schema (server from AMA_TEST_PG*).
 ''' </summary>
 Public Class StartTests
     Implements IDisposable
@@ -48,56 +47,28 @@ Public Class StartTests
             "<DBPASSWORD>" & _password & "</DBPASSWORD><SSL>False</SSL></settings>")
     End Sub
 
-    ''' <summary>The names of the windows on the display.</summary>
-    Private Shared Function WindowNames() As String
-        Using lister = Process.Start(New ProcessStartInfo("xwininfo", "-root -tree") With {
-                .UseShellExecute = False, .RedirectStandardOutput = True, .StandardOutputEncoding = Text.Encoding.UTF8})
-            Dim text = lister.StandardOutput.ReadToEnd()
-            lister.WaitForExit()
-            Return text
-        End Using
-    End Function
-
     ''' <summary>
-    ''' Where the runtime has WPF, the login window LoginForm3 shows on the display. Mono has none: the start then gets as
-    ''' far as LoginForm3, whose WPF host (WindowsFormsIntegration) it cannot load, and ends naming it (README).
+    ''' Sub Main shows the login form LoginForm3. Mono has no WPF: the start gets as far as LoginForm3, whose WPF host
+    ''' (WindowsFormsIntegration's ElementHost) it cannot load, and ends naming it (README, "Not runnable here").
     ''' </summary>
     <Fact>
-    Public Sub TheStartOpensTheLoginWindowOnADatabaseFromTheSchema()
+    Public Sub TheStartGetsToTheLoginFormOnADatabaseFromTheSchema()
         Dim exe = Path.Combine(AppContext.BaseDirectory, "AM Assistant.exe")
         Dim info As New ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False, .WorkingDirectory = AppContext.BaseDirectory,
             .RedirectStandardOutput = True, .RedirectStandardError = True}
         info.EnvironmentVariables("APPDATA") = _appData
         info.EnvironmentVariables("MONO_IOMAP") = "all"
-        Dim wpf = Type.GetType("System.Windows.Forms.Integration.ElementHost, WindowsFormsIntegration, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35") IsNot Nothing
         Using program = Process.Start(info)
             Dim output = program.StandardError.ReadToEndAsync()
             Try
-                If Not wpf Then
-                    Assert.True(program.WaitForExit(60000), "the program did not end")
-                    Assert.Contains("ManagerProcedureForms.LoginForm3", output.Result)
-                    Assert.Contains("WindowsFormsIntegration", output.Result)
-                    Return
-                End If
-                Dim title = LoginTitle()
-                Dim shown = False
-                For i = 1 To 120
-                    If program.HasExited Then Exit For
-                    If WindowNames().Contains("""" & title & """") Then shown = True : Exit For
-                    Thread.Sleep(500)
-                Next
-                Assert.True(shown, "no window """ & title & """ on the display")
+                Assert.True(program.WaitForExit(60000), "the program did not end")
+                Assert.Contains("ManagerProcedureForms.LoginForm3", output.Result)
+                Assert.Contains("WindowsFormsIntegration", output.Result)
             Finally
                 If Not program.HasExited Then program.Kill()
             End Try
         End Using
     End Sub
-
-    ''' <summary>The login form's title; apart, so that Mono compiles the test without loading LoginForm3.</summary>
-    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)>
-    Private Shared Function LoginTitle() As String
-        Return New ManagerProcedureForms.LoginForm3().Text
-    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Execute("postgres", "DROP DATABASE IF EXISTS " & _database & " WITH (FORCE)")
