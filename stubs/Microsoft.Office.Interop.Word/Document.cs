@@ -30,6 +30,7 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public event ApplicationEvents2_DocumentBeforeSaveEventHandler DocumentBeforeSave;
+        public event ApplicationEvents2_DocumentBeforeCloseEventHandler DocumentBeforeClose;
 
         public Microsoft.Office.Core.CommandBars CommandBars { get; } = new Microsoft.Office.Core.CommandBars();
         public Documents Documents => _documents;
@@ -66,6 +67,13 @@ namespace Microsoft.Office.Interop.Word
         {
             bool saveAsUI = false, cancel = false;
             DocumentBeforeSave?.Invoke(document, ref saveAsUI, ref cancel);
+            return !cancel;
+        }
+
+        internal bool BeforeClose(DocumentImpl document)
+        {
+            bool cancel = false;
+            DocumentBeforeClose?.Invoke(document, ref cancel);
             return !cancel;
         }
     }
@@ -234,6 +242,7 @@ namespace Microsoft.Office.Interop.Word
 
         public void Close([Optional] ref object SaveChanges, [Optional] ref object OriginalFormat, [Optional] ref object RouteDocument)
         {
+            if (!App.BeforeClose(this)) return;
             if (SaveChanges != null && !(SaveChanges is Missing) && Convert.ToInt32(SaveChanges) == -1 && File.Exists(FullName))
             {
                 Save();
@@ -573,7 +582,8 @@ namespace Microsoft.Office.Interop.Word
         public Field Add(Range Range, [Optional] ref object Type, [Optional] ref object Text, [Optional] ref object PreserveFormatting)
         {
             var range = (RangeImpl)Range;
-            string code = (Type is WdFieldType type && type == WdFieldType.wdFieldMergeField ? "MERGEFIELD " : "") + (Text as string ?? "");
+            string code = (Type is WdFieldType type && type == WdFieldType.wdFieldMergeField ? "MERGEFIELD " : "") + (Text as string ?? "")
+                + (PreserveFormatting is bool preserve && preserve ? " \\* MERGEFORMAT" : "");
             var field = new FieldImpl(_document, code, _document.NewRange(range.Start, range.End));
             _document.FieldList.Add(field);
             return field;

@@ -309,6 +309,8 @@ namespace Microsoft.Office.Interop.Word
     public interface ApplicationEvents2_Event
     {
         event ApplicationEvents2_DocumentBeforeSaveEventHandler DocumentBeforeSave;
+        event ApplicationEvents2_DocumentBeforeCloseEventHandler DocumentBeforeClose;
     }
     public delegate void ApplicationEvents2_DocumentBeforeSaveEventHandler(Document Doc, ref bool SaveAsUI, ref bool Cancel);
+    public delegate void ApplicationEvents2_DocumentBeforeCloseEventHandler(Document Doc, ref bool Cancel);
 }

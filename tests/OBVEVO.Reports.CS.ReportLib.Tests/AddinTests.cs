@@ -45,7 +45,7 @@ namespace OBVEVO.Reports.CS.ReportLib.Tests
             Assert.Equal("Должник", button.Caption);
             button.Execute();
             Word.Field field = word.ActiveDocument.Fields.Item(1);
-            Assert.Equal("MERGEFIELD LORDATEC.Должник.Наименование", field.Code.Text);
+            Assert.Equal("MERGEFIELD LORDATEC.Должник.Наименование \\* MERGEFORMAT", field.Code.Text);
             Assert.Equal("«LORDATEC.Должник.Наименование»", field.Result.Text);
         }
     }
