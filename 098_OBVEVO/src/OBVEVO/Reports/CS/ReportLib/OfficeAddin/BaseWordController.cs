@@ -249,12 +249,12 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
       }
     }
 
-    private void m_Word_DocumentBeforeClose(Word.Document Doc, ref bool Cancel)
+    internal void m_Word_DocumentBeforeClose(Word.Document Doc, ref bool Cancel)
     {
       ClearMarkFields(Doc);
     }
 
-    private void m_Word_DocumentBeforeSave(Word.Document Doc, ref bool SaveAsUI, ref bool Cancel)
+    internal void m_Word_DocumentBeforeSave(Word.Document Doc, ref bool SaveAsUI, ref bool Cancel)
     {
       ClearMarkFields(Doc);
     }

@@ -56,6 +56,11 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
 
         public void SetEvents()
         {
+            // The validity marks are taken off before Word saves or closes a document; the shading
+            // buttons start pressed as the active window shows the fields.
+            ((Word.ApplicationEvents2_Event)_word).DocumentBeforeSave += _controller.m_Word_DocumentBeforeSave;
+            ((Word.ApplicationEvents2_Event)_word).DocumentBeforeClose += _controller.m_Word_DocumentBeforeClose;
+            _controller.Loading();
         }
     }
 }
