@@ -358,7 +358,8 @@ namespace DigitalSignatureManager.ViewModels
 
         public void OpenDoc()
         {
-            if(DocumentInfo == null) { return; }
+            // A DocumentInfo restored at startup holds only a folder: there is no document to open.
+            if(DocumentInfo == null || string.IsNullOrEmpty(DocumentInfo.DocName)) { return; }
 
             var path = Path.Combine(DocumentInfo.FolderPath, DocumentInfo.DocName);
 
