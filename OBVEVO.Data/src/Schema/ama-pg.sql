@@ -2014,3 +2014,32 @@ ALTER TABLE CreditorClaimPawn ADD COLUMN IF NOT EXISTS next_id uuid;
 ALTER TABLE Account ADD COLUMN IF NOT EXISTS author uuid;
 ALTER TABLE ItemGroup ADD COLUMN IF NOT EXISTS author uuid;
 ALTER TABLE DeptorAccount ADD COLUMN IF NOT EXISTS sync_id uuid;
+
+-- i26: columns the code reads and writes under these names. The move of an estate sale into a deceased's-estate
+-- procedure (004 MoveRItoUD) copies them server-side: outgoing mail's parent letter, contact and document texts and
+-- delivery, reply and reminder dates (as 001's MailOut updates bind them), incoming mail's contact and document texts
+-- and receive date, a registry creditor's bank personal account, a meeting's address and note, a representative's
+-- default flag, a mail register's track number, the author of third-party property.
+ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS parent_id uuid;
+ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS contact_data text;
+ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS document_info text;
+ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS delivery_date timestamp;
+ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS reply_date timestamp;
+ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS remember_date timestamp;
+ALTER TABLE MailIn ADD COLUMN IF NOT EXISTS contact_data text;
+ALTER TABLE MailIn ADD COLUMN IF NOT EXISTS document_info text;
+ALTER TABLE MailIn ADD COLUMN IF NOT EXISTS receive_date timestamp;
+ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS creditor_bank_licschet text;
+ALTER TABLE Assembly ADD COLUMN IF NOT EXISTS assembly_address text;
+ALTER TABLE Assembly ADD COLUMN IF NOT EXISTS assembly_note text;
+ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS is_default boolean;
+ALTER TABLE MailRegistry ADD COLUMN IF NOT EXISTS post_track_number text;
+ALTER TABLE DeptorsProperty ADD COLUMN IF NOT EXISTS author uuid;
+-- The Kommersant notice of a procedure: its text and the date it was sent (107 PGKommersantMessagesDAO, 134 rsks bind).
+ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS submit_date timestamp;
+ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS submit_message text;
+-- The manager's account at the post's sending service (109 PacketRequestDAO reads them with every manager) and
+-- the public offers he accepted, as the number 032's RegisterTempDAO writes beside the two flags.
+ALTER TABLE Manager ADD COLUMN IF NOT EXISTS rpss_api_id text;
+ALTER TABLE Manager ADD COLUMN IF NOT EXISTS rpss_api_token text;
+ALTER TABLE Manager ADD COLUMN IF NOT EXISTS is_accept_status smallint;
