@@ -99,6 +99,31 @@ public class PacketRequestTests
         Assert.False(controller.TemplateExists(new SpouseInfo(), "admin", "реализация имущества"));
     }
 
+    [Fact]
+    public void A_request_reads_the_procedures_manager_with_his_account_at_the_posts_sending_service()
+    {
+        var managerId = Guid.NewGuid();
+        ManagerInfo manager = null;
+        var bridge = Bridge(Templates());
+        bridge.SetupGet(b => b.ManagerId).Returns(managerId);
+        bridge.Setup(b => b.CreateRegulationContact(It.IsAny<OrganizationInfo>(), "fns", It.IsAny<DebtorInfo>(), It.IsAny<ManagerInfo>(), true))
+            .Callback<OrganizationInfo, string, DebtorInfo, ManagerInfo, bool>((o, t, d, m, s) => manager = m);
+
+        using (var db = new SchemaDatabase())
+        using (var conn = db.Open())
+        {
+            db.Insert("Manager", ("manager_id", managerId), ("lastname", "Петров"), ("firstname", "Пётр"), ("middlename", "Петрович"),
+                ("rpss_api_id", "rpss-1"), ("rpss_api_token", "token"));
+            db.Insert("Deptor", ("deptor_id", DebtorId), ("name", "Иванов Иван Иванович"));
+            PacketRequestFactory.CoreFactory.BuildUnionPacketRequestController(conn, bridge.Object)
+                .CreateRegulationContact(new OrganizationInfo { Title = "ИФНС № 1" }, "fns");
+        }
+
+        Assert.Equal(managerId, manager.ManagerId);
+        Assert.Equal("Петров Пётр Петрович", manager.FullNames.Nominative);
+        Assert.Equal(("rpss-1", "token"), (manager.RpssApiId, manager.RpssApiToken));
+    }
+
     static Mock<IPacketRequestBridge> Bridge(string templates)
     {
         var bridge = new Mock<IPacketRequestBridge>();
