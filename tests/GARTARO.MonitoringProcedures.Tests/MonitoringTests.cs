@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Concurrent;
+using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 using System.Windows.Forms;
@@ -14,6 +15,9 @@ using GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Models;
 using GARTARO.MonitoringProcedures.Main;
 using GARTARO.MonitoringProcedures.Main.DataModels;
 using GARTARO.MonitoringProcedures.ProcedureList;
+using GARTARO.MonitoringProcedures.KommersantMessages;
+using GARTARO.MonitoringProcedures.KommersantMessages.Controllers;
+using Kommersant = GARTARO.MonitoringProcedures.KommersantMessages.Models;
 using GARTARO.MonitoringProcedures.KommersantMessages.Services;
 using GARTARO.MonitoringProcedures.ProcedureList.Controllers;
 using GARTARO.NameDeclension.Core;
@@ -70,7 +74,7 @@ public class MonitoringTests : IClassFixture<GartaroDatabase>
 
     class ListBridge : IProcedureListBridge
     {
-        public System.Collections.Generic.Dictionary<int, string> GetRegions() => new System.Collections.Generic.Dictionary<int, string>();
+        public Dictionary<int, string> GetRegions() => new Dictionary<int, string>();
         public Guid GetCurrentUserId() => Guid.Empty;
         public bool IsEnterprise() => false;
         public void FixSettingsIfClosedProcedure() { }
@@ -173,6 +177,50 @@ public class MonitoringTests : IClassFixture<GartaroDatabase>
             Assert.Contains("утвержден Иванов Иван Иванович (ИНН 770100000001, СНИЛС __________)", notice);
             Assert.EndsWith("Судебное заседание по рассмотрению дела о банкротстве не назначено.", notice);
             Assert.Equal(string.Empty, provider.FormulateDefaultMessage(Guid.NewGuid(), new Guid(OldObservation, 0, 0, new byte[8])));
+        }
+    }
+
+    /// <summary>The host program's side of the Kommersant tab: nothing of it is asked for by the list.</summary>
+    class KommersantBridge : IKommersantMessagesBridge
+    {
+        public void ShowAlert(string message, IWin32Window owner) { }
+        public bool ShowDialog(string message, IWin32Window owner) => false;
+        public Kommersant.ApplicationKommersantModel GetApplicationInfo(Guid manProcId) => null;
+        public string GetProcedurePath(Guid manProcId) => null;
+        public string GetRootPath() => null;
+        public string OpenFolderDialog(string folderName, IWin32Window owner) => null;
+        public bool SaveDocuments(Dictionary<string, string> documents,
+            Kommersant.ApplicationGenerationSettings settings,
+            List<Kommersant.ApplicationGenerationModel> documentList) => false;
+        public void CreateNewMailOut(OBVEVO.Domain.Mails.MailOutInfo newMailOut) { }
+        public bool IsManagerHasSign(Guid manProcId) => false;
+        public void SendStatisticToDatamart(int statisticSectionNumber) { }
+    }
+
+    [Fact]
+    public void Kommersant_tab_lists_procedures_whose_notice_is_not_sent_and_a_sent_notice_moves_to_the_sent_list()
+    {
+        var manager = Guid.NewGuid();
+        var sent = _db.Procedure(manager, "Омега", Competitive);
+        _db.Procedure(manager, "Омикрон", Competitive);
+        using (var conn = _db.Open())
+        {
+            var decliner = DeclinerFactory.CreateForString(DeclensionDAOFactory.CreateForPerson(conn));
+            var controller = new KommersantMessagesController(new KommersantBridge(),
+                new KommersantMessageProvider(new CaseData(), new SubmitionMessageService(decliner)), new ApplicationGenerationService(), decliner);
+            var tab = new KommersantMessagesTabExternal(controller, "file:///kommersantMessagesTab.index.html");
+            tab.OnTabInit(new Page(), null, new MonitoringProceduresSettings { FilterByManagerId = manager });
+
+            var unsent = tab.GetContent("{\"limit\":10,\"offset\":0,\"showSubmitted\":false}");
+            Assert.Contains("Омега", unsent);
+            Assert.Contains("Омикрон", unsent);
+            controller.SaveSubmitionList(new List<Kommersant.ProcedureInfo>
+                { new Kommersant.ProcedureInfo { ManprocId = sent, ProcedureTypeId = new Guid(Competitive, 0, 0, new byte[8]) } });
+            Assert.DoesNotContain("Омега", tab.GetContent("{\"limit\":10,\"offset\":0,\"showSubmitted\":false}"));
+            var submitted = tab.GetContent("{\"limit\":10,\"offset\":0,\"showSubmitted\":true}");
+            Assert.Contains("Омега", submitted);
+            Assert.DoesNotContain("Омикрон", submitted);
+            Assert.Contains("А40-1234/2024", (string)_db.Scalar("SELECT submit_message FROM ManagerProcedure WHERE manproc_id = @id", ("id", sent)));
         }
     }
 
