@@ -60,4 +60,30 @@ public class TaskFrontTests : IClassFixture<GartaroDatabase>
             Assert.Equal(new DateTime(2024, 3, 6), Assert.Single(front, t => t.Формулировка == "Внести данные о размещении сведений о введении процедуры в ЕФРСБ").К_сроку);
         }
     }
+
+    [Fact]
+    public void A_task_marked_done_is_registered_as_solved_on_its_date_and_leaves_the_front()
+    {
+        var manager = Guid.NewGuid();
+        var user = Guid.NewGuid();
+        var observation = _db.Procedure(manager, "Фи", 5, start: new DateTime(2024, 3, 1));
+        using (var conn = _db.Open())
+        {
+            var time = new Today();
+            var cases = new Дело(new ActualGuidProvider(), conn, time);
+            var scheduler = new Планировщик(new Постановщик(), cases, cases, time);
+            var procedures = cases.ВсеПроцедуры().Where(p => p.ID == observation.ToString()).ToList();
+            var task = scheduler.Запланировать_фронт_задач(new List<IЗадача>(), procedures).First(t => t.Формулировка == "Отправить \"Запрос в ИФНС\"");
+
+            // As the task panel's MarkTaskDone does it.
+            task.Статус = Статус.Отмечена_выполненной;
+            task.ПостановщикЗадачи = user;
+            task.ОтветственныйЗаВыполнение = user;
+            cases.Зарегистрировать_решение(task, "2");
+
+            Assert.Equal(time.Now.Date, cases.Задача_решена(task).ДатаРешения);
+            Assert.Equal(user, _db.Scalar("SELECT assignee_id FROM Appointments WHERE manproc_id = @id", ("id", observation)));
+            Assert.DoesNotContain(scheduler.Запланировать_фронт_задач(new List<IЗадача>(), procedures), t => t.Формулировка == task.Формулировка);
+        }
+    }
 }

@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using System.Globalization;
 
 namespace GARTARO.Robot
 {
@@ -27,12 +28,17 @@ namespace GARTARO.Robot
 
     public static class DbCommandExtensions
     {
-        /// <summary>Adds a parameter whose type the provider takes from the value.</summary>
+        /// <summary>
+        /// Adds a parameter whose type the provider takes from the value. The given SQL hands dates to date
+        /// columns as short-date text (ToShortDateString), which Jet turns into the column's date and PostgreSQL
+        /// refuses as text: such a text is bound as the date it stands for.
+        /// </summary>
         public static void AddWithValue(this IDbCommand command, string name, object value)
         {
             var parameter = command.CreateParameter();
             parameter.ParameterName = name;
-            parameter.Value = value ?? DBNull.Value;
+            parameter.Value = value is string text && DateTime.TryParseExact(text, CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern,
+                CultureInfo.CurrentCulture, DateTimeStyles.None, out var date) ? date : value ?? DBNull.Value;
             command.Parameters.Add(parameter);
         }
     }
