@@ -73,6 +73,20 @@ Public Class DatabaseTests
         Assert.Equal(DB.StatusDB.Ok, DB.GetStatusDB())
     End Sub
 
+    ''' <summary>The module wrappers and monitoring tabs open their own connections from g_Connection's string.</summary>
+    <Fact>
+    Public Sub TheOpenConnectionsStringOpensASecondConnection()
+        WriteSettings(CreateDatabase(True))
+        Assert.True(DB.OpenDatabaseConnectionBySettingsConfig(False))
+
+        Using second As New NpgsqlConnection(DB.g_Connection.ConnectionString)
+            second.Open()
+            Using command As New NpgsqlCommand("SELECT Value FROM SystemTable WHERE Key = 'VERSION'", second)
+                Assert.Equal(DBCommon.GetDBMasterVersion(), command.ExecuteScalar())
+            End Using
+        End Using
+    End Sub
+
     <Theory>
     <InlineData("6.100.2", DB.StatusDB.UpdateNeeded)>
     <InlineData("6.200", DB.StatusDB.UpdateNeeded)>

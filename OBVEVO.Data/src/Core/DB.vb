@@ -208,6 +208,8 @@ Public Module DB
         builder.Database = Settings.Instance.PGDBName
         builder.Username = Settings.Instance.PGDBUser
         builder.Password = Settings.Instance.PGDBPassword
+        ' The parts that open their own connections take g_Connection.ConnectionString, which keeps the password only so.
+        builder.PersistSecurityInfo = True
         builder.SslMode = If(Settings.Instance.PGSSL, SslMode.Require, SslMode.Disable)
         builder.CommandTimeout = 0
         builder.MinPoolSize = 1
