@@ -163,6 +163,9 @@ Namespace BO
             BaseFilterParams.Fill(ds.CreditorClaim, text, filterParams.FilterParams, Nothing, Nothing, values)
             For Each row As CreditorClaimRow In ds.CreditorClaim.Where(Function(r) r.RowState = DataRowState.Added).ToList()
                 row._have_group_id = Not row.Isclaim_group_idNull()
+                row._exclude = Not row.Isexclude_dateNull()
+                row._sum_paid = 0
+                row._confirmed_sum_paid = 0
                 row.AcceptChanges()
             Next
         End Sub

@@ -90,12 +90,18 @@ Namespace CreditorRegistryDSTableAdapters
             Return FillWhere(table, condition, values)
         End Function
 
-        ''' <summary>A claim belongs to a group of co-creditors when it has a claim_group_id.</summary>
+        ''' <summary>
+        ''' A claim belongs to a group of co-creditors when it has a claim_group_id, and is excluded
+        ''' when it has an exclude_date; its repaid sums start at 0.
+        ''' </summary>
         Protected Overrides Sub OnFilled(ByVal table As DataTable)
             For Each row As CreditorRegistryDS.CreditorClaimRow In table.Rows
                 If row.RowState <> DataRowState.Unchanged Then Continue For
                 row._have_group_id = Not row.Isclaim_group_idNull()
                 If row.Is_non_votingNull() Then row._non_voting = False
+                row._exclude = Not row.Isexclude_dateNull()
+                row._sum_paid = 0
+                row._confirmed_sum_paid = 0
                 row.AcceptChanges()
             Next
         End Sub
