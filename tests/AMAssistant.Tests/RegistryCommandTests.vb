@@ -102,6 +102,13 @@ Public Class RegistryCommandTests
         Assert.True(controller.EnabledCommand("MoveClaimToOtherQueueWithReason"))
     End Sub
 
+    <Fact>
+    Public Sub AHousingClaimsMoveIsEnabled()
+        AddClaim(100, 1, True)
+        Dim controller = Open(Of RegistryClaimsController)(Function(state) New ClaimContentState(state.CurrentContent).DataSource)
+        Assert.True(controller.EnabledCommand("MoveClaim"))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _database.Dispose()
     End Sub

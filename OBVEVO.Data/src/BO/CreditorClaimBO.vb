@@ -269,10 +269,11 @@ Namespace BO
             If calculateSums Then SetClaimsSumPaid(ds, Date.Now, False)
         End Sub
 
-        ''' <summary>The claims of the buildings' register (queue 100 and the builders' queues with a building), archived ones when asked.</summary>
+        ''' <summary>The claims of the buildings' register (queue 100 and the builders' queues with a building), archived ones when asked, with _is_hist as of now.</summary>
         Public Shared Sub GetListBuildings(ByVal manProcId As Guid, ByVal ds As CreditorRegistryDS, Optional ByVal transaction As IDbTransaction = Nothing, Optional ByVal includeArchive As Boolean = False)
             FillIn(ds, transaction, "CR.manproc_id = @p0 AND (CR.queue = @p1 OR CC.building_id IS NOT NULL OR CR.building_id IS NOT NULL)" &
                 If(includeArchive, "", " AND (CC.is_archive IS NULL OR CC.is_archive = @p2)") & " ORDER BY CC.number_line", manProcId, CByte(100), False)
+            CalculateIsHistoryForBuilding(ds, Date.Now, True, transaction)
         End Sub
 
         ''' <summary>The name of the claim's creditor.</summary>
