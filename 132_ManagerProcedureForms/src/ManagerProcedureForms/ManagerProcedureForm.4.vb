@@ -123,16 +123,23 @@ Namespace ManagerProcedureForms
                     ResolveContact(_additionalTab.Rosreestr)
                 End If
                 Dim transaction As IDbTransaction = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
-                procedureRow = FillProcedureRow(procedureRow)
                 ' Create replaces _manProcId. In mode 3, oldProcedureId is the source for the
                 ' accounts, related data and files copied below.
                 Dim oldProcedureId As Guid = _manProcId
-                If _formMode = 1 OrElse _formMode = 3 Then
-                    _manProcId = ManagerProcedureBO.Create(_procedureDataSet, WorkspaceState.CurrentUser, transaction)
-                    DataExchangeBO.CreateNew(_manProcId, transaction)
+                Try
+                    procedureRow = FillProcedureRow(procedureRow)
+                    If _formMode = 1 OrElse _formMode = 3 Then
+                        _manProcId = ManagerProcedureBO.Create(_procedureDataSet, WorkspaceState.CurrentUser, transaction)
+                        DataExchangeBO.CreateNew(_manProcId, transaction)
+                    Else
+                        ManagerProcedureBO.Update(_procedureDataSet, transaction)
+                    End If
                     transaction.Commit()
-                Else
-                    ManagerProcedureBO.Update(_procedureDataSet, transaction)
+                Catch
+                    transaction.Rollback()
+                    Throw
+                End Try
+                If _formMode = 2 Then
                     AppointmentBO.UpdateAppointmentsByManagerProcedure(procedureRow, Nothing)
                 End If
                 ' The procedure is already created at this point, so a failure here only warns and
