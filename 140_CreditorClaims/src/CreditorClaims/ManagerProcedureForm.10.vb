@@ -39,7 +39,7 @@ Partial Public Class ManagerProcedureForm
     ''' <summary>
     ''' Устанавливает фокус для формы при загрузке и сменах вкладок
     ''' </summary>
-    Private Sub OnTabSelectedChanged(sender As Object, e As System.EventArgs) Handles tabProps.SelectedIndexChanged
+    Private Sub OnTabSelectedChanged(sender As Object, e As System.EventArgs)
         ' Switching to the publish or additional tab revalidates it against the tab before it, so
         ' edits made elsewhere are reflected when the tab is shown.
         If tabProps.SelectedTab Is tabMeasure Then
@@ -105,7 +105,7 @@ Partial Public Class ManagerProcedureForm
     ''' found nothing changes.
     ''' </summary>
 
-    Private Sub ShowDeclarationDate() Handles Me.Closed
+    Private Sub ShowDeclarationDate()
 
         Dim declaration_date As String = String.Empty
         If Not _managerProcedureData.ManagerProcedure(0).Isdeclaration_dateNull() Then
@@ -115,7 +115,7 @@ Partial Public Class ManagerProcedureForm
     End Sub
 
 
-    Private Sub DrawTab(sender As Object, e As System.Windows.Forms.DrawItemEventArgs) Handles tabProps.DrawItem
+    Private Sub DrawTab(sender As Object, e As System.Windows.Forms.DrawItemEventArgs)
         Dim gr As System.Drawing.Graphics = e.Graphics
         Dim br As Brush
         Dim tp As TabPage = tabProps.TabPages(e.Index)

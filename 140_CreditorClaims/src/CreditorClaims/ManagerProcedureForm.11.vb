@@ -177,7 +177,7 @@ Namespace ManagerProcedureForms
         ''' Runs when oldPacketRequest is clicked.
         ''' </summary>
 
-        Private Sub ManagerProcedureForm_Closed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Closed
+        Private Sub ManagerProcedureForm_Closed(ByVal sender As Object, ByVal e As EventArgs)
             ' Handlers are detached once the form has closed.
             UnsubscribeEvents()
         End Sub

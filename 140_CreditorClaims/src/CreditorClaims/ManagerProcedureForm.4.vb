@@ -106,7 +106,7 @@ Namespace ManagerProcedureForms
         End Sub
 
 
-        Private Sub BindMeasureListEvents(sender As Object, e As EventArgs) Handles MyBase.Load
+        Private Sub BindMeasureListEvents(sender As Object, e As EventArgs)
             AddHandler _measureList.NewMeasureEvent, AddressOf AddMeasure
             AddHandler _measureList.EditMeasureEvent, AddressOf EditMeasure
             AddHandler _measureList.DeleteMeasureEvent, AddressOf DeleteMeasure

@@ -30,7 +30,7 @@ Partial Public Class ManagerProcedureForm
 
 #Region "Страницы"
 
-    Private Sub SaveClick(sender As Object, e As EventArgs) Handles btnOk.Click
+    Private Sub SaveClick(sender As Object, e As EventArgs)
 
         If OBVEVO.Common.Common.g_IsEnterprise Then
             Try

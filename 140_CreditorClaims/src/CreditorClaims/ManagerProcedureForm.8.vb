@@ -29,7 +29,7 @@ Namespace ManagerProcedureForms
 
 
 #Region "Group / Sort in teamgrid"
-        Private Sub OnSortPopupClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSortPopup.Popup
+        Private Sub OnSortPopupClick(ByVal sender As Object, ByVal e As System.EventArgs)
             Try
                 Call CheckSortMenuItems(mnuSortPopup, ctlTeamGrid)
             Catch exc As Exception
@@ -97,7 +97,7 @@ Namespace ManagerProcedureForms
 #End Region
 
 
-        Private Sub OnProcedureCardClick(sender As System.Object, e As System.EventArgs) Handles btnPackageRequests.Click
+        Private Sub OnProcedureCardClick(sender As System.Object, e As System.EventArgs)
             Try
                 If g_IsEnterprise AndAlso Not IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, AppCommands.CommonEmployer.Create) Then
                     Alert.Warning(Me, NotEnoughEmplAccessLevel())
@@ -186,7 +186,7 @@ Namespace ManagerProcedureForms
                 Throw New BOException("Ошибка при получении жалоб АУ", ex)
             End Try
         End Sub
-        Private Sub OnAppealsSelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles lstAppeals.DoubleClick
+        Private Sub OnAppealsSelectionChanged(ByVal sender As Object, ByVal e As EventArgs)
             ' -1 means no item is selected.
             If lstAppeals.SelectedIndex <> -1 Then
                 EditAppealAt(lstAppeals.SelectedIndex)
@@ -195,7 +195,7 @@ Namespace ManagerProcedureForms
 #End Region
 
 #Region "toolbar in teamgrid"
-        Private Sub OnAppealsToolbarClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles tlbAppeals.ButtonClick
+        Private Sub OnAppealsToolbarClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs)
             ExecuteAppealCommand(CStr(e.Button.Tag))
         End Sub
 #End Region
