@@ -898,11 +898,10 @@ Namespace OBVEVO.Interop.Controllers
                 ExportBuilding(writer, manProcId)
             End If
             Dim registryRows As New List(Of CreditorRegistryDS.CreditorRegistryRow)
-            ' Main registry claims are those with queue 11 and above, except 41 to 44, 50 and 100.
-            ' For example, 11, 30 and 45 pass, while 10, 42, 50 and 100 do not. Queues 11 to 15
-            ' also pass, so with both registry switches on, those claims appear in both sections.
+            ' Main registry claims are those outside the current claims' queues 11 to 15, except
+            ' 41 to 44, 50 and 100. For example, 1, 3, 10 and 45 pass, while 11, 42, 50 and 100 do not.
             Dim claims = From c As CreditorRegistryDS.CreditorClaimRow In creditorRegistry.CreditorClaim.Rows
-                         Where c._queue >= 11 AndAlso c._queue <> 100 AndAlso Not (c._queue >= 41 AndAlso c._queue <= 44) AndAlso c._queue <> 50
+                         Where (c._queue < 11 OrElse c._queue > 15) AndAlso c._queue <> 100 AndAlso Not (c._queue >= 41 AndAlso c._queue <= 44) AndAlso c._queue <> 50
                          Order By c.claim_id
                          Select c
 
@@ -912,7 +911,7 @@ Namespace OBVEVO.Interop.Controllers
                                            Where DirectCast(r, CreditorRegistryDS.CreditorRegistryRow).registry_id = rowVar.registry_id).FirstOrDefault, CreditorRegistryDS.CreditorRegistryRow)
                 Dim registriesChildRows = From c As CreditorRegistryDS.CreditorRegistryRow In creditorRegistry.CreditorRegistry.Rows
                                           Where DirectCast(c, CreditorRegistryDS.CreditorRegistryRow).root_id = registry.root_id And
-                                              DirectCast(c, CreditorRegistryDS.CreditorRegistryRow).queue >= 11 AndAlso
+                                              (DirectCast(c, CreditorRegistryDS.CreditorRegistryRow).queue < 11 OrElse DirectCast(c, CreditorRegistryDS.CreditorRegistryRow).queue > 15) AndAlso
                                               DirectCast(c, CreditorRegistryDS.CreditorRegistryRow).queue <> 100 AndAlso Not _
                                               (DirectCast(c, CreditorRegistryDS.CreditorRegistryRow).queue >= 41 AndAlso
                                               DirectCast(c, CreditorRegistryDS.CreditorRegistryRow).queue <= 44) AndAlso
