@@ -23,6 +23,7 @@ namespace OBVEVO.Model.Tests
         private readonly string _database = "ama_test_" + Guid.NewGuid().ToString("N");
         private readonly Guid _manProcId = Guid.NewGuid();
         private readonly Guid _managerId = Guid.NewGuid();
+        private readonly Guid _deptorId = Guid.NewGuid();
 
         private static string Env(string name, string defaultValue)
         {
@@ -57,10 +58,9 @@ namespace OBVEVO.Model.Tests
             connection.Open();
             DB.g_Connection = connection;
             Execute(connection, File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")));
-            var deptorId = Guid.NewGuid();
-            Execute(connection, "INSERT INTO Deptor (deptor_id, name) VALUES (@p0, @p1)", deptorId, "ООО \"Ромашка\"");
+            Execute(connection, "INSERT INTO Deptor (deptor_id, name) VALUES (@p0, @p1)", _deptorId, "ООО \"Ромашка\"");
             Execute(connection, "INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, closed) VALUES (@p0, @p1, @p2, @p3, false)",
-                _manProcId, _managerId, DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), deptorId);
+                _manProcId, _managerId, DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), _deptorId);
         }
 
         public void Dispose()
@@ -105,6 +105,27 @@ namespace OBVEVO.Model.Tests
             Assert.Equal(new DateTime(2024, 3, 1, 10, 0, 0), (DateTime)meetings[meeting.Id.ToString()]["дата"]);
             Assert.Equal("-", (string)meetings[meeting.Id.ToString()]["основание"]);
             Assert.Equal("101000", (string)meetings[meeting.Id.ToString()]["индекс"]);
+        }
+
+        [Fact]
+        public void ABuildersNoticeListHoldsItsHousingCreditors()
+        {
+            var connection = (NpgsqlConnection)DB.g_Connection;
+            Execute(connection, "UPDATE Deptor SET category = @p0 WHERE deptor_id = @p1", DeptorBO.BuilderCategory, _deptorId);
+            var contactId = Guid.NewGuid();
+            var registryId = Guid.NewGuid();
+            // As the contact form saves a person: the postal address left empty.
+            Execute(connection, "INSERT INTO Contact (contact_id, type_id, lastname, firstname, middlename, region1, post_index, city, a_address, region2, post_index2, city2, a_address2) " +
+                "VALUES (@p0, @p1, 'Петров', 'Пётр', 'Петрович', 'Москва', '101000', 'Москва', 'ул. Ленина, д. 1', '', '', '', '')", contactId, DBCommon.GetGuid(DBCommon.ContactType.Person));
+            Execute(connection, "INSERT INTO CreditorRegistry (registry_id, root_id, manproc_id, contact_id, queue, part, date_in) VALUES (@p0, @p0, @p1, @p2, 100, 1, @p3)",
+                registryId, _manProcId, contactId, new DateTime(2024, 1, 10));
+            Execute(connection, "INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, root_id, claim, building_sum, date_in, include, status, is_archive) VALUES (@p0, @p1, @p2, @p0, 'Квартира № 5', 2500000, @p3, true, 0, false)",
+                Guid.NewGuid(), registryId, _manProcId, new DateTime(2024, 1, 10));
+
+            var members = JArray.Parse(JsonDBFactory.GetCreditorsBuildersForNotification(_manProcId, new DateTime(2024, 3, 1)));
+            var member = Assert.Single(members);
+            Assert.Equal(contactId, (Guid)member["id"]);
+            Assert.Equal("Петров Пётр Петрович", (string)member["наименованиеУчастника"]);
         }
     }
 }

@@ -41,6 +41,18 @@ Namespace CreditorRegistryDSTableAdapters
             Return FillWhere(table, condition, values)
         End Function
 
+        ''' <summary>
+        ''' The creditors of the buildings' register (queue 100) are the ones a count over the
+        ''' housing claims (a meeting's calculation type 100) takes.
+        ''' </summary>
+        Protected Overrides Sub OnFilled(ByVal table As DataTable)
+            For Each row As CreditorRegistryDS.CreditorRegistryRow In table.Rows
+                If row.RowState <> DataRowState.Unchanged Then Continue For
+                row._selected_for_operation = Not row.IsqueueNull() AndAlso row.queue = 100
+                row.AcceptChanges()
+            Next
+        End Sub
+
     End Class
 
     ''' <summary>
