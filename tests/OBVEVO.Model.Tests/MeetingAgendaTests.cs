@@ -101,7 +101,12 @@ namespace OBVEVO.Model.Tests
             Assert.True((bool)procedures[_manProcId.ToString()]["текущая"]);
 
             Execute((NpgsqlConnection)DB.g_Connection, "UPDATE Assembly SET post_index = '101000' WHERE assembly_id = @p0", meeting.Id);
+            Execute((NpgsqlConnection)DB.g_Connection, "INSERT INTO Manager (manager_id, lastname, firstname, middlename, a_city) VALUES (@p0, 'Иванов', 'Иван', 'Иванович', 'Тверь')", _managerId);
+            Execute((NpgsqlConnection)DB.g_Connection, "UPDATE Deptor SET city = 'Москва', a_address = 'ул. Ленина, д. 1' WHERE deptor_id = @p0", _deptorId);
             var meetings = JObject.Parse(JsonDBFactory.GetProcedureAgendaFull(_manProcId));
+            Assert.Equal("Тверь Иванов И.И.", (string)meetings[meeting.Id.ToString()]["управляющий"]);
+            Assert.Equal("Москва", (string)meetings[meeting.Id.ToString()]["город"]);
+            Assert.Equal("ул. Ленина, д. 1", (string)meetings[meeting.Id.ToString()]["адресПроведения"]);
             Assert.Equal(new DateTime(2024, 3, 1, 10, 0, 0), (DateTime)meetings[meeting.Id.ToString()]["дата"]);
             Assert.Equal("-", (string)meetings[meeting.Id.ToString()]["основание"]);
             Assert.Equal("101000", (string)meetings[meeting.Id.ToString()]["индекс"]);

@@ -174,7 +174,7 @@ Namespace BO
         Private Shared Function SelectTextOf(ByVal condition As String) As String
             Dim command As New StringBuilder()
             command.Append("SELECT CC.*, CR.queue AS _queue, CR.part AS _part, CR.contact_id AS _contact_id, CR.creditor_no AS _creditor_no, ")
-            command.Append("COALESCE(NULLIF(CR.name, ''), ").Append(RegistrySql.ContactName("C")).Append(") AS _name, C.inn AS _inn ")
+            command.Append("COALESCE(NULLIF(CR.name, ''), ").Append(RegistrySql.ContactName("C")).Append(") AS _name, C.inn AS _inn, CASE WHEN CC.canvote THEN 1 ELSE 0 END AS _voted ")
             command.Append("FROM (CreditorClaim AS CC LEFT JOIN CreditorRegistry AS CR ON CR.registry_id = CC.registry_id) ")
             command.Append("LEFT JOIN Contact AS C ON C.contact_id = CR.contact_id WHERE ").Append(condition)
             Return command.ToString()

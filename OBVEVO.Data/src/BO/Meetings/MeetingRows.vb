@@ -30,7 +30,7 @@ End Namespace
 Partial Public Class CreditorRegistryDS
 
     Partial Public Class CreditorClaimRow
-        ''' <summary>1 when the claim's creditor has voted at the meeting counted (the select's _voted), else 0.</summary>
+        ''' <summary>1 when the claim votes (the select's _voted, from canvote), else 0.</summary>
         Public ReadOnly Property _voted As Integer
             Get
                 Return CInt(If(BO.MeetingRowValues.Value(Me, "_voted"), 0))
@@ -68,7 +68,7 @@ End Class
 Partial Public Class AssemblyDS
 
     Partial Public Class AssemblyRow
-        ''' <summary>The manager's town abbreviation, where the select joins it.</summary>
+        ''' <summary>The manager's town, where the select joins it.</summary>
         Public ReadOnly Property ManagerCityAbbr As String
             Get
                 Return CStr(BO.MeetingRowValues.Value(Me, "ManagerCityAbbr"))
@@ -82,14 +82,14 @@ Partial Public Class AssemblyDS
             End Get
         End Property
 
-        ''' <summary>The meeting's town, where the select joins it.</summary>
+        ''' <summary>The meeting's town (the debtor's), where the select joins it.</summary>
         Public ReadOnly Property city As String
             Get
                 Return CStr(BO.MeetingRowValues.Value(Me, "city"))
             End Get
         End Property
 
-        ''' <summary>The meeting's address, where the select joins it.</summary>
+        ''' <summary>The meeting's address (the debtor's), where the select joins it.</summary>
         Public ReadOnly Property d_address As String
             Get
                 Return CStr(BO.MeetingRowValues.Value(Me, "d_address"))

@@ -1,11 +1,21 @@
 Namespace AssemblyDSTableAdapters
 
-    ''' <summary>Reads and writes the meetings of procedures (Assembly rows; type is BO.AssemblyType).</summary>
+    ''' <summary>
+    ''' Reads and writes the meetings of procedures (Assembly rows; type is BO.AssemblyType), read with
+    ''' the procedure's manager (his town as ManagerCityAbbr, "Фамилия И.О." as ManagerShortName) and
+    ''' its debtor's town (city) and address (d_address), which the meeting list shows.
+    ''' </summary>
     Public Class AssemblyTableAdapter
         Inherits TableAdapterBase
 
+        Private Const SelectText As String =
+            "SELECT AS1.*, M.a_city AS ManagerCityAbbr, TRIM(COALESCE(M.lastname, '') || ' ' || COALESCE(LEFT(NULLIF(TRIM(M.firstname), ''), 1) || '.', '') || " &
+            "COALESCE(LEFT(NULLIF(TRIM(M.middlename), ''), 1) || '.', '')) AS ManagerShortName, D.city AS city, D.a_address AS d_address " &
+            "FROM ((Assembly AS AS1 LEFT JOIN ManagerProcedure AS MP ON MP.manproc_id = AS1.manproc_id) " &
+            "LEFT JOIN Manager AS M ON M.manager_id = MP.manager_id) LEFT JOIN Deptor AS D ON D.deptor_id = MP.deptor_id"
+
         Public Sub New()
-            MyBase.New("Assembly", "SELECT AS1.* FROM Assembly AS AS1", "assembly_id")
+            MyBase.New("Assembly", SelectText, "assembly_id")
         End Sub
 
         Public Function Fill(ByVal table As AssemblyDS.AssemblyDataTable) As Integer

@@ -57,8 +57,9 @@ Namespace CreditorRegistryDSTableAdapters
 
     ''' <summary>
     ''' Reads claims with what the registry views take from the claim's creditor (queue, part,
-    ''' contact, its number and name, the contact's INN and address), the building's name and
-    ''' whether the claim's kind gives no vote, and writes the claim rows.
+    ''' contact, its number and name, the contact's INN and address), the building's name,
+    ''' whether the claim's kind gives no vote and whether the claim votes (_voted, 1 when canvote),
+    ''' and writes the claim rows.
     ''' </summary>
     Public Class CreditorClaimTableAdapter
         Inherits TableAdapterBase
@@ -67,7 +68,7 @@ Namespace CreditorRegistryDSTableAdapters
             "SELECT CC.*, CR.queue AS _queue, CR.part AS _part, CR.contact_id AS _contact_id, CR.creditor_no AS _creditor_no, " &
             "COALESCE(NULLIF(CR.name, ''), " & ContactName("C") & ") AS _name, " &
             "C.inn AS _inn, C.post_index AS _post_index, C.region1 AS _region1, C.city AS _city, C.a_address AS _a_address, " &
-            "B.name AS _building_name, CM.non_voting AS _non_voting " &
+            "B.name AS _building_name, CM.non_voting AS _non_voting, CASE WHEN CC.canvote THEN 1 ELSE 0 END AS _voted " &
             "FROM (((CreditorClaim AS CC LEFT JOIN CreditorRegistry AS CR ON CR.registry_id = CC.registry_id) " &
             "LEFT JOIN Contact AS C ON C.contact_id = CR.contact_id) " &
             "LEFT JOIN Building AS B ON B.building_id = COALESCE(CC.building_id, CR.building_id)) " &
