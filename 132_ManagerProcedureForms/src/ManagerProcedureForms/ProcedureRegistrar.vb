@@ -42,8 +42,9 @@ Public Class ProcedureRegistrar
 
     ''' <summary>
     ''' The loop repeats while the result is None or BackToSelectProcedure. It ends on Cancel, on a
-    ''' closed selection or exchange form, or after a save. Any exception is reported and the
-    ''' container is returned as it stands.
+    ''' closed selection or exchange form, on the save form's "create with the standard form"
+    ''' (IsUseOldForm, which the callers answer with the procedure form), or after a save. Any
+    ''' exception is reported and the container is returned as it stands.
     ''' </summary>
     Public Function RunRegistration() As TempRecordsContainer
         Dim registrationResult As RegistrationChoice = RegistrationChoice.None
@@ -245,6 +246,15 @@ Public Class ProcedureRegistrar
                             DeleteTempProcedure(procedureInfo)
                         End If
                         Exit While
+                    Case RegistrationChoice.StandartForm
+                        'Нажали "Создать стандартной формой": временная процедура не нужна, вызывающий откроет обычную форму создания процедуры
+                        LogMessage(debtorShortName,
+                                   "Форма сохранения данных по процедуре закрыта - будет открыта стандартная форма создания процедуры.")
+                        If tempProcedureCreated AndAlso procedureInfo.ManProcId <> Guid.Empty Then
+                            DeleteTempProcedure(procedureInfo)
+                        End If
+                        container.IsUseOldForm = True
+                        Exit While
                     Case RegistrationChoice.BackToSelectProcedure
                         LogMessage(debtorShortName,
                                    "Форма сохранения данных по процедуре закрыта - возврат к выбору процедуры из списка.")
@@ -344,8 +354,9 @@ Public Class ProcedureRegistrar
     End Function
 
     ''' <summary>
-    ''' On OK procedureInfo becomes the form's CourtProcInfo. Any other close gives Cancel and
-    ''' leaves procedureInfo unchanged.
+    ''' On OK procedureInfo becomes the form's CourtProcInfo. The form's "create with the standard
+    ''' form" (Ignore) gives StandartForm; any other close gives Cancel. Both leave procedureInfo
+    ''' unchanged.
     ''' </summary>
     Private Function ShowRegistrar(ByRef procedureInfo As CourtProcedureInfo, ByVal cloneValues As Boolean, ByVal needResultInput As Boolean) As RegistrationChoice
 
@@ -353,6 +364,8 @@ Public Class ProcedureRegistrar
             If createForm.ShowDialog(AppState.MainForm) = DialogResult.OK Then
                 procedureInfo = createForm.CourtProcInfo
                 Return createForm._exitAction
+            ElseIf createForm._exitAction = RegistrationChoice.StandartForm Then
+                Return RegistrationChoice.StandartForm
             Else
                 Return RegistrationChoice.Cancel
             End If
