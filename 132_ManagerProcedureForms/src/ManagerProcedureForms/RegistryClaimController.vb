@@ -606,14 +606,14 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Sub MoveDraftToOtherQueue() ' Перенести проект требования в другую очередь
-            Dim fc As Global.MoveClaimForm
+            Dim fc As SelectQueueForm2
             Dim DestinationQueue As Byte
             Dim DestinationPart As Byte
 
-            fc = New Global.MoveClaimForm(ClaimRow._queue, ClaimRow._part, AMAState.IsBuilderDeptor, False)
+            fc = New SelectQueueForm2(ClaimRow._queue, ClaimRow._part, AMAState.IsBuilderDeptor, False)
             If fc.ShowDialog(AMAState.MainForm) = System.Windows.Forms.DialogResult.OK Then
-                DestinationQueue = fc.SelectedQueue
-                DestinationPart = fc.SelectedPart
+                DestinationQueue = fc.ResultQueue
+                DestinationPart = fc.ResultKind
 
                 ' For builder debtors the form's numbering is shifted: a chosen 3 becomes 10 and a
                 ' chosen 4 becomes 3. The test for 3 must come first; swapped, a chosen 4 would
@@ -984,10 +984,10 @@ Namespace ManagerProcedureForms
             lNewSum = ClaimRow.claim_sum
 
             If lNewSum > lSumPaid Then   'если требование полностью погашено нельзя переносить
-                Dim pf As Global.MoveClaimForm = New Global.MoveClaimForm(ClaimRow._queue, ClaimRow._part, AMAState.IsBuilderDeptor, False)
+                Dim pf As SelectQueueForm2 = New SelectQueueForm2(ClaimRow._queue, ClaimRow._part, AMAState.IsBuilderDeptor, False)
                 If pf.ShowDialog(AMAState.MainForm) = DialogResult.OK Then
-                    Dim DestQueue As Byte = pf.SelectedQueue
-                    Dim DestPart As Byte = pf.SelectedPart
+                    Dim DestQueue As Byte = pf.ResultQueue
+                    Dim DestPart As Byte = pf.ResultKind
                     Dim DestInfo As String = String.Empty
                     Dim DestInfoPart As String = String.Empty
 
