@@ -109,6 +109,24 @@ Public Class RegistryCommandTests
         Assert.True(controller.EnabledCommand("MoveClaim"))
     End Sub
 
+    <Fact>
+    Public Sub TheCurrentClaimsSectionOffersItsOwnCommands()
+        AddClaim(11, 0, False)
+        Dim controller = Open(Of CreditorClaimController)(
+                              Function(state)
+                                  Dim ds As New CreditorRegistryDS()
+                                  BO.CreditorClaimBO.GetListCurrent(state.ManProcId, ds, 0, True, True)
+                                  Return ds.CreditorClaim
+                              End Function)
+        CreditorClaims.RegistryController.RegistryCurControllerInstance = TryCast(CObj(controller), CreditorClaims.RegistryController)
+        Assert.Equal({"NewClaimMenu", "MassRepaymentClaims", "PrintRegistryCurrent", "CloneClaim", "DelClaim", "OtherMenu"}, controller.ToolbarActions.Select(Function(a) a.Command))
+        Dim moves = controller.PopupActions.Single(Function(a) a.Command = "MoveClaimToOtherQueueMenu")
+        Assert.Equal({"MoveClaimToFirstQueue", "MoveClaimToSecondQueue", "MoveClaimToThirdQueue", "MoveClaimToFourthQueue", "MoveClaimToFifthQueue"}, moves.PrSubAction.Select(Function(a) a.Command))
+        Assert.False(controller.EnabledCommand("MoveClaimToFirstQueue"))
+        Assert.True(controller.EnabledCommand("MoveClaimToSecondQueue"))
+        Assert.True(controller.EnabledCommand("PrintRegistryCurrent"))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _database.Dispose()
     End Sub

@@ -16,7 +16,7 @@ Imports GARTARO.UserPermission
 
 Namespace ManagerProcedureForms
 Public Class CreditorClaimController
-  Inherits RegistryController
+  Inherits CreditorClaims.RegistryController
 
   Public ClaimGrid As CreditorClaimViewState = Nothing
 
@@ -202,13 +202,13 @@ Public Class CreditorClaimController
 
   Public Overrides ReadOnly Property ToolbarActions() As OBVEVO.UIBase.Action()
     Get
-      Return New OBVEVO.UIBase.Action() {RegistryActions.GetNewClaimMenu(TypeDeptor), RegistryActions.MassRepaymentAction, RegistryActions.PrintRegistryAction, RegistryActions.CloneClaimAction, RegistryActions.DeleteClaimAction, RegistryActions.GetOtherMenu(TypeDeptor)}
+      Return New OBVEVO.UIBase.Action() {Actions2.NewClaimMenu(TypeDeptor), Actions2.MassRepayment, Actions2.PrintRegistry, Actions2.CloneClaim, Actions2.DeleteClaim, CreateOtherMenu()}
     End Get
   End Property
 
   Public Overrides ReadOnly Property PopupActions() As OBVEVO.UIBase.Action()
     Get
-      Return New OBVEVO.UIBase.Action() {RegistryActions.ClaimPropsAction, RegistryActions.CloneClaimAction, RegistryActions.PrintRegistryAction, RegistryActions.DeleteClaimAction, RegistryActions.GetDistributeMenu(TypeDeptor), RegistryActions.GetMoveWithReasonMenu(TypeDeptor)
+      Return New OBVEVO.UIBase.Action() {Actions2.ClaimProperties, Actions2.CloneClaim, Actions2.PrintRegistry, Actions2.DeleteClaim, Actions2.DistributeMoney(IsPhysicalProcedure()), Actions2.MoveToOtherQueueMenu(IsPhysicalProcedure())
                          }
     End Get
   End Property
