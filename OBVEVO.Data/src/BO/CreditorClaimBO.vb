@@ -163,6 +163,9 @@ Namespace BO
             BaseFilterParams.Fill(ds.CreditorClaim, text, filterParams.FilterParams, Nothing, Nothing, values)
             For Each row As CreditorClaimRow In ds.CreditorClaim.Where(Function(r) r.RowState = DataRowState.Added).ToList()
                 row._have_group_id = Not row.Isclaim_group_idNull()
+                row._exclude = Not row.Isexclude_dateNull()
+                row._sum_paid = 0
+                row._confirmed_sum_paid = 0
                 row.AcceptChanges()
             Next
         End Sub
@@ -171,7 +174,7 @@ Namespace BO
         Private Shared Function SelectTextOf(ByVal condition As String) As String
             Dim command As New StringBuilder()
             command.Append("SELECT CC.*, CR.queue AS _queue, CR.part AS _part, CR.contact_id AS _contact_id, CR.creditor_no AS _creditor_no, ")
-            command.Append("COALESCE(NULLIF(CR.name, ''), ").Append(RegistrySql.ContactName("C")).Append(") AS _name, C.inn AS _inn ")
+            command.Append("COALESCE(NULLIF(CR.name, ''), ").Append(RegistrySql.ContactName("C")).Append(") AS _name, C.inn AS _inn, CASE WHEN CC.canvote THEN 1 ELSE 0 END AS _voted ")
             command.Append("FROM (CreditorClaim AS CC LEFT JOIN CreditorRegistry AS CR ON CR.registry_id = CC.registry_id) ")
             command.Append("LEFT JOIN Contact AS C ON C.contact_id = CR.contact_id WHERE ").Append(condition)
             Return command.ToString()
@@ -266,10 +269,11 @@ Namespace BO
             If calculateSums Then SetClaimsSumPaid(ds, Date.Now, False)
         End Sub
 
-        ''' <summary>The claims of the buildings' register (queue 100 and the builders' queues with a building), archived ones when asked.</summary>
+        ''' <summary>The claims of the buildings' register (queue 100 and the builders' queues with a building), archived ones when asked, with _is_hist as of now.</summary>
         Public Shared Sub GetListBuildings(ByVal manProcId As Guid, ByVal ds As CreditorRegistryDS, Optional ByVal transaction As IDbTransaction = Nothing, Optional ByVal includeArchive As Boolean = False)
             FillIn(ds, transaction, "CR.manproc_id = @p0 AND (CR.queue = @p1 OR CC.building_id IS NOT NULL OR CR.building_id IS NOT NULL)" &
                 If(includeArchive, "", " AND (CC.is_archive IS NULL OR CC.is_archive = @p2)") & " ORDER BY CC.number_line", manProcId, CByte(100), False)
+            CalculateIsHistoryForBuilding(ds, Date.Now, True, transaction)
         End Sub
 
         ''' <summary>The name of the claim's creditor.</summary>
