@@ -238,28 +238,11 @@ namespace GALRIRIX.PrintEnvelopeAPI
 		}
 
 		/// <summary>
-		/// Reads the per-user opt-in flag; a missing key or value means off.
+		/// The per-user opt-in flag the settings window saves (settings.config); unset means off.
 		/// </summary>
 		public static bool IsUseIntegration()
 		{
-			StringBuilder regBuilder = new StringBuilder();
-			regBuilder.Append("SOFTWARE\\").Append(Application.CompanyName);
-			regBuilder.Append("\\Помощник Арбитражного Управляющего\\1.0\\");
-			string strPath = regBuilder.ToString();
-			bool isUseIntegration = false;
-			Microsoft.Win32.RegistryKey subKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strPath, false);
-			if (subKey != null)
-			{
-				try
-				{
-					isUseIntegration = Convert.ToBoolean(subKey.GetValue("AIntegrationPEP", false));
-				}
-				finally
-				{
-					subKey.Close();
-				}
-			}
-			return isUseIntegration;
+			return OBVEVO.Common.Settings.Instance.AIntegrationPEP;
 		}
 
 		private static string WriteXml(Data [] datas)
