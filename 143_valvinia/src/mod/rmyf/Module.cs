@@ -21,7 +21,7 @@ using valvinia.wbi;
 
 namespace valvinia.mod.rmyf
 {
-    public class Module : MarshalByRefObject, valvinia.mod.rmyf.IModule
+    public class Module : MarshalByRefObject, valvinia.mod.rmyf.IModule, valvinia.mod.IModule
     {
         //для обновления состояния объекта в удалённом домене используется метод InitializeLifetimeService
         private ISponsor m_Sponsor = new Sponsor();
