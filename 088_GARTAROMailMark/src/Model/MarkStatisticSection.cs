@@ -16,8 +16,6 @@ namespace GARTARO.MailMark.Model
         /// <summary>
         /// Новая отметка
         /// </summary>
-        AddNewMark,
-        // apph2: the list of marks opened (the incoming mail's controller reports it).
-        MarkListForm
+        AddNewMark
     }
 }

@@ -113,9 +113,9 @@ Public Class MailInController
                 _MailMarkController = MailMarkFactory.GetMailInMarkController(OBVEVO.Data.DB.g_Connection,
                     Sub(Sum As MarkStatisticSection)
                         Select Case Sum
-                            Case MarkStatisticSection.MarkListForm
-                                DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, 403)
                             Case MarkStatisticSection.AddNewMark
+                                DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, 403)
+                            Case MarkStatisticSection.ChangeColor
                                 DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, 402)
                             Case Else
                                 Throw New ArgumentException("Неизвстная метка статистики")
