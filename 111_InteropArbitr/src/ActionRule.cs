@@ -20,7 +20,7 @@ namespace Interop.Arbitr
                     param.value = ParamsVault.Instance.GetParamByName(param.Key).value;
                 }
             }
-            return (ActionRulesFuncs.Instance.GetParamByName(Name).value as Delegate).Method.Invoke(null, RuleParams.Select(param => param.value).ToArray());
+            return (ActionRulesFuncs.Instance.GetParamByName(Name).value as Delegate).DynamicInvoke(RuleParams.Select(param => param.value).ToArray());
         }
 	}
 }

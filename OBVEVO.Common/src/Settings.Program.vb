@@ -231,7 +231,7 @@ Partial Public Class Settings
 
     Public ReadOnly Property ALinkArbitr As String
         Get
-            Return GetValue("ALinkArbitr", "https://kad.arbitr.ru")
+            Return GetValue("ALinkArbitr", "https://kad.arbitr.ru/")
         End Get
     End Property
 
