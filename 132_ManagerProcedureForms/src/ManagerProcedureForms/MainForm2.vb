@@ -145,15 +145,15 @@ Namespace CreditorClaims
 
         ''' <summary>Re-reads the sections for the selected procedure and the toolbar.</summary>
         Public Sub RefreshContent()
-            _navigateFull.RefreshView(_state.ManProcId)
-            _navigateMini.RefreshView(_state.ManProcId)
+            _navigateFull.RefreshView(_state.ProcedureID)
+            _navigateMini.RefreshView(_state.ProcedureID)
             ManagerPanel.Refresh()
         End Sub
 
         ''' <summary>Re-reads the section navigation for the selected procedure (after a list refresh or a visibility change).</summary>
         Public Sub ClearFilter()
-            _navigateFull.RefreshView(_state.ManProcId)
-            _navigateMini.RefreshView(_state.ManProcId)
+            _navigateFull.RefreshView(_state.ProcedureID)
+            _navigateMini.RefreshView(_state.ProcedureID)
         End Sub
 
         ''' <summary>After the debtor's category changed its meetings' type: the sections and the shown list are read again.</summary>
