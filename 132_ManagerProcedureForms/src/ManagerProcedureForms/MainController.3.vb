@@ -427,6 +427,10 @@ Namespace ManagerProcedureForms
                         ' This command is accepted on purpose and does nothing. Its Case stops it
                         ' from reaching the base controller.
                         Me.DoNothing()
+                    Case "Refresh", "StateChanged"
+                        ' Sent before a section is loaded (each section's controller handles them
+                        ' itself): the main controller has no content of its own to refresh.
+                        Me.DoNothing()
                     Case "Km1CImport"
                         Me.ImportEstateFrom1C()
                     Case "HelpAbout"

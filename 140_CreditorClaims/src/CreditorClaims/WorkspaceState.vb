@@ -465,7 +465,7 @@ Namespace CreditorClaims
             End Get
         End Property
 
-        Dim _isFirstLoadingSection As Boolean
+        Dim _isFirstLoadingSection As Boolean = True
         Public Property IsFirstLoading() As Boolean
             Get
                 Return _isFirstLoadingSection
