@@ -1,4 +1,5 @@
 Imports System.Windows.Forms.Integration
+Imports OBVEVO.Common
 Imports OBVEVO.UI
 Imports OBVEVO.UIBase
 
@@ -35,6 +36,9 @@ Namespace CreditorClaims
         ''' <summary>The manager's tasks that the task list and the task page show and change.</summary>
         Public ReadOnly ManagerTaskController As New TaskFrontService()
         Private _taskPropsHost As ElementHost
+
+        ''' <summary>Ticks the scheduled tasks (notifications, query checks, news, licence check, toolbar refresh) while the window is open.</summary>
+        Private ReadOnly _tasksTimer As New Timer() With {.Interval = 1000}
 
         Public Sub New(ByVal args As String())
             _args = args
@@ -116,6 +120,16 @@ Namespace CreditorClaims
             _controller.DoCommand("FillManagerProperties")
             _controller.DoCommand("RefreshProcedureList")
             _controller.DoCommand(WorkspaceState.DefaultSectionName)
+            If Settings.Instance.AShowManagerTaskPanel Then ShowManagerTaskPanel() Else HideManagerTaskPanel()
+            AddHandler _tasksTimer.Tick, AddressOf TaskScheduler.Instance.OnTasksTick
+            _tasksTimer.Start()
+            ' The user's scheduled background data exchange, as a settings save starts it.
+            BackgroundDataExchange.Instance.LoadUserSettings()
+        End Sub
+
+        Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+            _tasksTimer.Dispose()
+            MyBase.OnFormClosed(e)
         End Sub
 
         ''' <summary>
@@ -180,11 +194,13 @@ Namespace CreditorClaims
         End Sub
 
         Public Sub ShowManagerTaskPanel()
+            Settings.Instance.AManagerTaskOpened = True
             _taskListHost.Visible = True
             _taskList.LoadTaskListView()
         End Sub
 
         Public Sub HideManagerTaskPanel()
+            Settings.Instance.AManagerTaskOpened = False
             _taskListHost.Visible = False
         End Sub
 
