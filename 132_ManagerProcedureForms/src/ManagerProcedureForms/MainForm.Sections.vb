@@ -74,7 +74,7 @@ Partial Public Class MainController
             ' Every subsection method assigns ContentView before calling this. If it is Nothing,
             ' nothing is shown and IsFirstLoading stays True.
             If .ContentView IsNot Nothing Then
-                If TypeOf .ContentView Is GridSectionControl Then
+                If TypeOf .ContentView Is ExtGridControl Then
                     ' Only grid views raise selection changes. Each new grid view gets its own
                     ' handler, so the action menu follows the rows selected in it.
                     AddHandler .GridContentView.ChangedSelectedRows, AddressOf OnSelectedRowsChanged
@@ -454,7 +454,7 @@ Partial Public Class MainController
 
     Public Sub ShowMassaAllByGroupSection()
         AMAState.CurrentSection = "MassaAllSectionByGroup"
-        m_Inst = New EstateController(View)
+        m_Inst = New ItemsActionsView(View)
         AMAState.MassaAllSectionKey = "MassaAllSectionByGroup"
         AMAState.ContentView = New GroupMassaGrid()
         LoadContentView()
@@ -462,7 +462,7 @@ Partial Public Class MainController
 
     Public Sub ShowMassaAllByListSection()
         AMAState.CurrentSection = "MassaAllSectionByList"
-        m_Inst = New EstateController(View)
+        m_Inst = New ItemsActionsCompactView(View)
         AMAState.MassaAllSectionKey = "MassaAllSectionByList"
         AMAState.ContentView = New ListMassaGrid()
         LoadContentView()
