@@ -687,9 +687,9 @@ Partial Public Class MainController
 
 
     Public Sub OpenPostalLettersUtility()
-        Dim MIRENORAppPath As String = Nothing
+        Dim MIRENORAppPath As String = String.Empty
         Try
-            Dim IsInstalPath As String = Microsoft.Win32.Registry.GetValue(String.Format("HKEY_LOCAL_MACHINE\SOFTWARE\{0}\Утилита подготовки писем для Почты России\", "ООО_LORDATEC"), "InstallRoot", String.Empty).ToString()
+            Dim IsInstalPath As String = CStr(Microsoft.Win32.Registry.GetValue(String.Format("HKEY_LOCAL_MACHINE\SOFTWARE\{0}\Утилита подготовки писем для Почты России\", "ООО_LORDATEC"), "InstallRoot", String.Empty))
             If Not String.IsNullOrEmpty(IsInstalPath) Then
                 ' Дополняем путь до файла значением из реестра
                 IsInstalPath = IO.Path.Combine(IsInstalPath, "MIRENOR.App.exe")
