@@ -1,0 +1,130 @@
+Imports System.Reflection
+Imports System.Runtime.Serialization
+Imports System.Threading
+Imports System.Windows.Forms
+Imports CreditorClaims
+Imports ManagerProcedureForms
+Imports OBVEVO.Data
+Imports OBVEVO.UIBase
+
+''' <summary>
+''' The main window's commands and timers as MainForm2 starts them, in what runs without WPF: MainController with
+''' the WorkspaceState the window gives it, the estate list's controllers and the scheduler that the window's
+''' timer ticks. MainController's constructor registers with WindowManager, whose test of the view's type loads
+''' MainForm2 and with it WPF's ElementHost, which Mono lacks; the controllers are therefore made without their
+''' constructors and given the view the constructor would have kept.
+''' </summary>
+<Collection("database")>
+Public Class MainWindowTests
+    Implements IDisposable
+
+    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _userId As Guid = Guid.NewGuid()
+    Private ReadOnly _managerId As Guid = Guid.NewGuid()
+
+    Private Shared Sub Execute(sql As String, ParamArray values As Object())
+        Using command = DB.g_Connection.CreateCommand()
+            command.CommandText = sql
+            For i = 0 To values.Length - 1
+                Dim parameter = command.CreateParameter()
+                parameter.ParameterName = "@p" & i
+                parameter.Value = values(i)
+                command.Parameters.Add(parameter)
+            Next
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Public Sub New()
+        Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
+        WorkspaceState.CurrentUser = New GARTARO.Domain.User() With {.Id = _userId, .ManagerId = _managerId}
+        WorkspaceState.CurrentManagerId = _managerId
+    End Sub
+
+    ''' <summary>MainController as MainForm2 makes it: over the window's view, whose state is a new WorkspaceState.</summary>
+    Private Shared Function NewController(Of T As MainController)() As T
+        Dim view As New BaseView()
+        Dim state As New WorkspaceState(view)
+        OBVEVO.Common.GAppContext.Instance.MainForm = New Form()
+        Dim controller = CType(FormatterServices.GetUninitializedObject(GetType(T)), T)
+        GetType(AMABaseController).GetField("pView", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(controller, view)
+        view.Controller = controller
+        Return controller
+    End Function
+
+    <Fact>
+    Public Sub AtTheStartOfTheWindowTheDefaultSectionIsLetThrough()
+        Dim controller = NewController(Of MainController)()
+        Assert.True(controller.EnabledCommand(WorkspaceState.DefaultSectionName))
+        controller.AMAState.CurrentSection = WorkspaceState.DefaultSectionName
+        controller.AMAState.IsFirstLoading = False
+        Assert.False(controller.EnabledCommand(WorkspaceState.DefaultSectionName))
+    End Sub
+
+    ''' <summary>
+    ''' Before a section's controller takes over, the procedure list's refresh and the sections send "Refresh" and
+    ''' "StateChanged" to the main controller; the base controller would answer with its modal "not implemented"
+    ''' warning, so the command is run on a thread of its own that must come back.
+    ''' </summary>
+    <Theory>
+    <InlineData("Refresh")>
+    <InlineData("StateChanged")>
+    Public Sub TheMainControllerAcceptsTheCommandsSentBeforeASectionIsLoaded(command As String)
+        Dim controller = NewController(Of MainController)()
+        Dim run As New Thread(Sub() controller.DoCommand(command)) With {.IsBackground = True}
+        run.Start()
+        Assert.True(run.Join(20000), "DoCommand(""" & command & """) did not come back")
+    End Sub
+
+    <Fact>
+    Public Sub TheEstateListsOfferTheirItemCommands()
+        Dim byGroup = CType(FormatterServices.GetUninitializedObject(GetType(ItemsActionsView)), ItemsActionsView)
+        Dim byList = CType(FormatterServices.GetUninitializedObject(GetType(ItemsActionsCompactView)), ItemsActionsCompactView)
+        Dim commands = Function(actions As Action()) actions.SelectMany(Function(a) a.PrSubAction.Select(Function(s) s.Command).Concat({a.Command})).ToList()
+        Dim group = commands(byGroup.ToolbarActions)
+        Dim list = commands(byList.ToolbarActions)
+        For Each name In {"NewObject", "NewDebt", "CloneItem", "Exposure", "SplitMassa", "ChangeGroup", "SummaryTable"}
+            Assert.Contains(name, group)
+            Assert.Contains(name, list)
+        Next
+        Assert.Contains("NewGroup", group)
+        Assert.Contains("DeleteCustomGroup", group)
+        Assert.DoesNotContain("NewGroup", list)
+        Assert.Contains("DeleteItemByList", list)
+        Assert.Contains("ShowItemProps", commands(byList.PopupActions))
+    End Sub
+
+    ''' <summary>
+    ''' One tick of the scheduler, on a window's thread as MainForm2's timer gives it, runs the notification check
+    ''' for the signed-in user: a procedure that ends within the days of AMessageDays gets its message.
+    ''' </summary>
+    <Fact>
+    Public Sub ATickOfTheSchedulerRunsTheNotificationCheck()
+        Dim deptorId = Guid.NewGuid(), manProcId = Guid.NewGuid()
+        Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", deptorId)
+        Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start, procedure_finish, closed) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, false)",
+                manProcId, _managerId, DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings), deptorId, Date.Today.AddMonths(-5), Date.Today.AddDays(2))
+
+        Dim window As New Thread(Sub()
+                                     TaskScheduler.Instance.OnTasksTick(Nothing, EventArgs.Empty)
+                                     TaskScheduler.Instance.WaitUntilIdle()
+                                 End Sub) With {.IsBackground = True}
+        window.SetApartmentState(ApartmentState.STA)
+        window.Start()
+        Assert.True(window.Join(120000), "the scheduled tasks did not end")
+
+        Dim message = Assert.Single(BO.MessageBO.GetAll(_userId).Messages.Where(Function(m) m.object_id = manProcId))
+        Assert.Equal(String.Format("Окончание процедуры {0:dd.MM.yyyy} — ООО Ромашка", Date.Today.AddDays(2)), message.title)
+    End Sub
+
+    <Fact>
+    Public Sub TheWordAddinInstallerStandsBesideTheProgram()
+        Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(GetType(OfficeAddinInstaller).Assembly.Location), "AMAOfficeAddinInstaller.exe")))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        WorkspaceState.CurrentUser = Nothing
+        WorkspaceState.CurrentManagerId = Guid.Empty
+        _database.Dispose()
+    End Sub
+End Class
