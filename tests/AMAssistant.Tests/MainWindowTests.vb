@@ -22,31 +22,18 @@ Public Class MainWindowTests
     Private ReadOnly _userId As Guid = Guid.NewGuid()
     Private ReadOnly _managerId As Guid = Guid.NewGuid()
 
-    Private Shared Sub Execute(sql As String, ParamArray values As Object())
-        Using command = DB.g_Connection.CreateCommand()
-            command.CommandText = sql
-            For i = 0 To values.Length - 1
-                Dim parameter = command.CreateParameter()
-                parameter.ParameterName = "@p" & i
-                parameter.Value = values(i)
-                command.Parameters.Add(parameter)
-            Next
-            command.ExecuteNonQuery()
-        End Using
-    End Sub
-
     Public Sub New()
-        Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
+        ProcedureExportImportTests.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
         WorkspaceState.CurrentUser = New GARTARO.Domain.User() With {.Id = _userId, .ManagerId = _managerId}
         WorkspaceState.CurrentManagerId = _managerId
     End Sub
 
     ''' <summary>MainController as MainForm2 makes it: over the window's view, whose state is a new WorkspaceState.</summary>
-    Private Shared Function NewController(Of T As MainController)() As T
+    Private Shared Function NewController() As MainController
         Dim view As New BaseView()
         Dim state As New WorkspaceState(view)
         OBVEVO.Common.GAppContext.Instance.MainForm = New Form()
-        Dim controller = CType(FormatterServices.GetUninitializedObject(GetType(T)), T)
+        Dim controller = CType(FormatterServices.GetUninitializedObject(GetType(MainController)), MainController)
         GetType(AMABaseController).GetField("pView", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(controller, view)
         view.Controller = controller
         Return controller
@@ -54,7 +41,7 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub AtTheStartOfTheWindowTheDefaultSectionIsLetThrough()
-        Dim controller = NewController(Of MainController)()
+        Dim controller = NewController()
         Assert.True(controller.EnabledCommand(WorkspaceState.DefaultSectionName))
         controller.AMAState.CurrentSection = WorkspaceState.DefaultSectionName
         controller.AMAState.IsFirstLoading = False
@@ -70,7 +57,7 @@ Public Class MainWindowTests
     <InlineData("Refresh")>
     <InlineData("StateChanged")>
     Public Sub TheMainControllerAcceptsTheCommandsSentBeforeASectionIsLoaded(command As String)
-        Dim controller = NewController(Of MainController)()
+        Dim controller = NewController()
         Dim run As New Thread(Sub() controller.DoCommand(command)) With {.IsBackground = True}
         run.Start()
         Assert.True(run.Join(20000), "DoCommand(""" & command & """) did not come back")
@@ -101,8 +88,8 @@ Public Class MainWindowTests
     <Fact>
     Public Sub ATickOfTheSchedulerRunsTheNotificationCheck()
         Dim deptorId = Guid.NewGuid(), manProcId = Guid.NewGuid()
-        Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", deptorId)
-        Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start, procedure_finish, closed) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, false)",
+        ProcedureExportImportTests.Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", deptorId)
+        ProcedureExportImportTests.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start, procedure_finish, closed) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, false)",
                 manProcId, _managerId, DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings), deptorId, Date.Today.AddMonths(-5), Date.Today.AddDays(2))
 
         Dim window As New Thread(Sub()

@@ -17,7 +17,7 @@ Public Class ProcedureExportImportTests
     Private ReadOnly _deptorId As Guid = Guid.NewGuid()
     Private ReadOnly _procedureId As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)
 
-    Private Shared Sub Execute(sql As String, ParamArray values As Object())
+    Friend Shared Sub Execute(sql As String, ParamArray values As Object())
         Using command = DB.g_Connection.CreateCommand()
             command.CommandText = sql
             For i = 0 To values.Length - 1
