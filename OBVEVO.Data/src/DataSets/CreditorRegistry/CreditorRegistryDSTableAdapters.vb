@@ -41,12 +41,25 @@ Namespace CreditorRegistryDSTableAdapters
             Return FillWhere(table, condition, values)
         End Function
 
+        ''' <summary>
+        ''' The creditors of the buildings' register (queue 100) are the ones a count over the
+        ''' housing claims (a meeting's calculation type 100) takes.
+        ''' </summary>
+        Protected Overrides Sub OnFilled(ByVal table As DataTable)
+            For Each row As CreditorRegistryDS.CreditorRegistryRow In table.Rows
+                If row.RowState <> DataRowState.Unchanged Then Continue For
+                row._selected_for_operation = Not row.IsqueueNull() AndAlso row.queue = 100
+                row.AcceptChanges()
+            Next
+        End Sub
+
     End Class
 
     ''' <summary>
     ''' Reads claims with what the registry views take from the claim's creditor (queue, part,
-    ''' contact, its number and name, the contact's INN and address), the building's name and
-    ''' whether the claim's kind gives no vote, and writes the claim rows.
+    ''' contact, its number and name, the contact's INN and address), the building's name,
+    ''' whether the claim's kind gives no vote and whether the claim votes (_voted, 1 when canvote),
+    ''' and writes the claim rows.
     ''' </summary>
     Public Class CreditorClaimTableAdapter
         Inherits TableAdapterBase
@@ -55,7 +68,7 @@ Namespace CreditorRegistryDSTableAdapters
             "SELECT CC.*, CR.queue AS _queue, CR.part AS _part, CR.contact_id AS _contact_id, CR.creditor_no AS _creditor_no, " &
             "COALESCE(NULLIF(CR.name, ''), " & ContactName("C") & ") AS _name, " &
             "C.inn AS _inn, C.post_index AS _post_index, C.region1 AS _region1, C.city AS _city, C.a_address AS _a_address, " &
-            "B.name AS _building_name, CM.non_voting AS _non_voting " &
+            "B.name AS _building_name, CM.non_voting AS _non_voting, CASE WHEN CC.canvote THEN 1 ELSE 0 END AS _voted " &
             "FROM (((CreditorClaim AS CC LEFT JOIN CreditorRegistry AS CR ON CR.registry_id = CC.registry_id) " &
             "LEFT JOIN Contact AS C ON C.contact_id = CR.contact_id) " &
             "LEFT JOIN Building AS B ON B.building_id = COALESCE(CC.building_id, CR.building_id)) " &
@@ -90,12 +103,18 @@ Namespace CreditorRegistryDSTableAdapters
             Return FillWhere(table, condition, values)
         End Function
 
-        ''' <summary>A claim belongs to a group of co-creditors when it has a claim_group_id.</summary>
+        ''' <summary>
+        ''' A claim belongs to a group of co-creditors when it has a claim_group_id, and is excluded
+        ''' when it has an exclude_date; its repaid sums start at 0.
+        ''' </summary>
         Protected Overrides Sub OnFilled(ByVal table As DataTable)
             For Each row As CreditorRegistryDS.CreditorClaimRow In table.Rows
                 If row.RowState <> DataRowState.Unchanged Then Continue For
                 row._have_group_id = Not row.Isclaim_group_idNull()
                 If row.Is_non_votingNull() Then row._non_voting = False
+                row._exclude = Not row.Isexclude_dateNull()
+                row._sum_paid = 0
+                row._confirmed_sum_paid = 0
                 row.AcceptChanges()
             Next
         End Sub
