@@ -19,7 +19,7 @@ Public Class ProcedureExportImportTests
     Private ReadOnly _currentClaimId As Guid = Guid.NewGuid()
     Private ReadOnly _mainClaimId As Guid = Guid.NewGuid()
 
-    Private Shared Sub Execute(sql As String, ParamArray values As Object())
+    Friend Shared Sub Execute(sql As String, ParamArray values As Object())
         Using command = DB.g_Connection.CreateCommand()
             command.CommandText = sql
             For i = 0 To values.Length - 1
