@@ -130,7 +130,7 @@ Namespace ManagerProcedureForms
 					Return StartupAction.RunFormAdmin
 				End If
 
-				If Not CheckUpdate() Then
+				If Not CheckLicense() Then
 					Return StartupAction.Close
 				End If
 
@@ -141,22 +141,22 @@ Namespace ManagerProcedureForms
 
 				Select Case WorkspaceState.GetStatusRegistred
 					Case OBVEVO.WorkContext.StatusRegistred.IsSupported
-						If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
+						If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not CheckUpdate() Then
 							Return StartupAction.Close
 						End If
 					Case OBVEVO.WorkContext.StatusRegistred.PureTrial, OBVEVO.WorkContext.StatusRegistred.PureTrialExpired
-						' For trial states, the registration dialog is offered only while the
-						' trial end date has not passed.
-						If WorkspaceState.MaxTrialDate >= DateTime.Now AndAlso WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
+						' For trial states, the database is updated only while the trial end date
+						' has not passed.
+						If WorkspaceState.MaxTrialDate >= DateTime.Now AndAlso WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not CheckUpdate() Then
 							Return StartupAction.Close
 						End If
 					Case OBVEVO.WorkContext.StatusRegistred.IsSupportedExpired, OBVEVO.WorkContext.StatusRegistred.NotSupported
-						If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not ShowRegistrationDialog() Then
+						If WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not CheckUpdate() Then
 							Return StartupAction.Close
 						End If
 				End Select
 
-				' Any state other than Ok, including UpdateNeeded after registration, sends the
+				' Any state other than Ok, including UpdateNeeded after the update, sends the
 				' user to the admin form.
 				If WorkspaceState.GetStatusDB(True) <> OBVEVO.Data.DB.StatusDB.Ok Then
 					Return StartupAction.RunFormAdmin
