@@ -21,8 +21,19 @@ Namespace ManagerProcedureForms
             AddHandler Application.ThreadException, Sub(sender, e) Alert.ShowErrorBox(e.Exception)
             AddHandler AppDomain.CurrentDomain.UnhandledException, Sub(sender, e) Alert.ShowErrorBox(CType(e.ExceptionObject, Exception))
 
+            Configure()
             GAppContext.Instance.MainForm = New LoginForm3(args)
             Application.Run(GAppContext.Instance)
+        End Sub
+
+        ''' <summary>
+        ''' What the start hands on before the login: the licence's manager matching, which
+        ''' LicenseManager2 asks LicenseManager3 for (is a manager licensed, which managers the licence
+        ''' server adds to the list).
+        ''' </summary>
+        Friend Sub Configure()
+            LicenseManager2.MatchManager = AddressOf LicenseManager3.IsManagerNameLicensed
+            LicenseManager2.FilterManagers = AddressOf LicenseManager3.UpdateManagerLicenses
         End Sub
 
     End Module
