@@ -103,6 +103,9 @@ Public Class StartTests
         Assert.Equal(OBVEVO.WorkContext.StatusRegistred.NotRegistred, WorkspaceState.GetStatusRegistred)
         Assert.Equal(New Version(2, 1, 1, 0), WorkspaceState.LegalVersion.Version)
         Assert.False(CBool(program.GetType("CreditorClaims.LicenseManager2").GetMethod("ManagerExists").Invoke(Nothing, {"Иванов", "Иванович", "Иван"})))
+        ' The start also set up the document library in the program's folders: the grid export's document, as meta-inf.xml
+        ' lists it there, with its element.
+        Assert.Equal(1, OBVEVO.Reports.CS.ReportLib.DocumentFactory.TheInstance.Produce(OBVEVO.Reports.Documents.GridReport, Nothing).GetElements().Count)
     End Sub
 
     ''' <summary>The names of the methods a method calls, in the order of its code (members of WPF types do not resolve here).</summary>
