@@ -339,7 +339,7 @@ Namespace OBVEVO.ServiceAdmin
         Private Shared Function UpdateDB(ByVal ueInfoText As IWin32Window) As Boolean
             Dim dialog As DbUpdateWizardForm = New DbUpdateWizardForm
             ' Shown in the taskbar only when the owner window is the login form.
-            dialog.ShowInTaskbar = (TypeOf ueInfoText Is LoginForm2)
+            dialog.ShowInTaskbar = (TypeOf ueInfoText Is LoginForm3)
             dialog.ShowDialog(ueInfoText)
 
             ' Success is judged by the database status after the wizard, not by the wizard's
@@ -411,7 +411,7 @@ Namespace OBVEVO.ServiceAdmin
         Private Sub RunAMA()
             CloseDatabaseConnection()
             If Launcher.PrepareDatabase() Then
-                Dim eEfrsbSetting As New LoginForm2
+                Dim eEfrsbSetting As New LoginForm3
                 eEfrsbSetting.Show()
                 GAppContext.Instance.MainForm = eEfrsbSetting
                 ' Cleared before closing, so closing the admin form does not end the application.

@@ -19,9 +19,9 @@ Namespace OBVEVO.ServiceAdmin
 #End Region
 
 #Region " Property "
-        Public ReadOnly Property AdminForm() As CreditorClaims.AdminForm
+        Public ReadOnly Property AdminForm() As ManagerProcedureForms.AdminForm
             Get
-                Return CType(Me.View, CreditorClaims.AdminForm)
+                Return CType(Me.View, ManagerProcedureForms.AdminForm)
             End Get
         End Property
 
