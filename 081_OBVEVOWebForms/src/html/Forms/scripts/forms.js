@@ -1,0 +1,145 @@
+// Shared by the pages of html/Forms: the form's bridge (window.external in the WebBrowser, the host object
+// "external" in WebView2), the model JSON shown as fields and read back, lists as tables, a button per
+// bridge method, and the answers to the bridge's background requests (window.externalObj.success/fail).
+var ext = window.chrome && window.chrome.webview ? window.chrome.webview.hostObjects.sync.external : window.external;
+
+function parse(text) {
+    if (text === null || text === undefined || text === '') { return null; }
+    return typeof text === 'string' ? JSON.parse(text) : text;
+}
+
+function el(id) {
+    return typeof id === 'string' ? document.getElementById(id) : id;
+}
+
+// Fills the blanks of model from defaults (a new record gets the fields the bridge reads back).
+function merge(model, defaults) {
+    model = model || {};
+    for (var key in defaults) {
+        if (!defaults.hasOwnProperty(key)) { continue; }
+        if (model[key] === undefined || model[key] === null) { model[key] = defaults[key]; }
+        else if (defaults[key] && typeof defaults[key] === 'object' && !(defaults[key] instanceof Array)) { merge(model[key], defaults[key]); }
+    }
+    return model;
+}
+
+// The model's fields as inputs in box (nested objects and lists as groups); an edit goes back into the model.
+function fields(box, model) {
+    box = el(box);
+    box.innerHTML = '';
+    for (var key in model) {
+        if (model.hasOwnProperty(key)) { field(box, model, key); }
+    }
+    return model;
+}
+
+function field(box, obj, key) {
+    var value = obj[key];
+    if (value !== null && typeof value === 'object') {
+        var group = document.createElement('fieldset');
+        var legend = document.createElement('legend');
+        legend.appendChild(document.createTextNode(key));
+        group.appendChild(legend);
+        box.appendChild(group);
+        fields(group, value);
+        return;
+    }
+    var label = document.createElement('label');
+    label.style.display = 'block';
+    var input = document.createElement('input');
+    if (typeof value === 'boolean') {
+        input.type = 'checkbox';
+        input.checked = value;
+        input.onclick = function () { obj[key] = input.checked; };
+    } else {
+        input.value = value === null || value === undefined ? '' : value;
+        input.onchange = function () {
+            obj[key] = typeof value === 'number' && input.value !== '' && !isNaN(input.value) ? Number(input.value) : input.value;
+        };
+    }
+    label.appendChild(document.createTextNode(key + ' '));
+    label.appendChild(input);
+    box.appendChild(label);
+}
+
+// A list as a table with a column per plain field of its rows; clicking a row hands it to onRow.
+function table(box, list, onRow) {
+    box = el(box);
+    box.innerHTML = '';
+    var grid = document.createElement('table');
+    grid.border = 1;
+    list = list || [];
+    var columns = [];
+    for (var key in list[0] || {}) {
+        if (list[0].hasOwnProperty(key) && (list[0][key] === null || typeof list[0][key] !== 'object')) { columns.push(key); }
+    }
+    var head = grid.insertRow(-1);
+    for (var c = 0; c < columns.length; c++) { head.insertCell(-1).appendChild(document.createTextNode(columns[c])); }
+    for (var i = 0; i < list.length; i++) {
+        (function (item) {
+            var row = grid.insertRow(-1);
+            for (var c = 0; c < columns.length; c++) {
+                var v = item[columns[c]];
+                row.insertCell(-1).appendChild(document.createTextNode(v === null || v === undefined ? '' : v));
+            }
+            if (onRow) { row.onclick = function () { onRow(item, row); }; }
+        })(list[i]);
+    }
+    box.appendChild(grid);
+    return grid;
+}
+
+function button(box, text, onclick) {
+    var b = document.createElement('button');
+    b.appendChild(document.createTextNode(text));
+    b.onclick = onclick;
+    el(box).appendChild(b);
+    return b;
+}
+
+// One button per bridge method that takes no arguments; after gets the method's answer.
+function actions(box, names, after) {
+    for (var i = 0; i < names.length; i++) {
+        (function (name) {
+            button(box, name, function () {
+                var answer = ext[name]();
+                if (after) { after(answer, name); }
+            });
+        })(names[i]);
+    }
+}
+
+// A button that hands one part of the model to a dialog of the bridge and puts the dialog's answer back.
+function part(box, text, model, key, method, redraw) {
+    return button(box, text, function () {
+        var value = model[key];
+        var answer = ext[method](typeof value === 'string' ? value : JSON.stringify(value));
+        if (answer) {
+            model[key] = typeof value === 'string' ? answer : parse(answer);
+            if (redraw) { redraw(); }
+        }
+    });
+}
+
+// A background request: the bridge answers later through window.externalObj with the request's id,
+// made here (request) or handed back by the bridge (answer).
+var pending = {}, lastRequest = 0;
+function answer(id, onSuccess) {
+    pending[id] = onSuccess;
+    return id;
+}
+function request(onSuccess) {
+    lastRequest++;
+    return answer(String(lastRequest), onSuccess);
+}
+window.externalObj = {
+    success: function (id, data) {
+        var done = pending[id];
+        delete pending[id];
+        if (done) { done(data); }
+    },
+    fail: function (id, data) {
+        delete pending[id];
+        alert(data);
+    }
+};
