@@ -143,3 +143,13 @@ window.externalObj = {
         alert(data);
     }
 };
+
+// A search box: find(text) gives the bridge's answer (a JSON list), a click on a found row hands it to onPick.
+function search(box, find, onPick) {
+    box = el(box);
+    var input = document.createElement('input');
+    var found = document.createElement('div');
+    box.appendChild(input);
+    button(box, 'Найти', function () { table(found, parse(find(input.value)), onPick); });
+    box.appendChild(found);
+}
