@@ -54,7 +54,8 @@ function field(box, obj, key) {
     } else {
         input.value = value === null || value === undefined ? '' : value;
         input.onchange = function () {
-            obj[key] = typeof value === 'number' && input.value !== '' && !isNaN(input.value) ? Number(input.value) : input.value;
+            if (input.value === '' && value === null) { obj[key] = null; }
+            else { obj[key] = typeof value === 'number' && input.value !== '' && !isNaN(input.value) ? Number(input.value) : input.value; }
         };
     }
     label.appendChild(document.createTextNode(key + ' '));
