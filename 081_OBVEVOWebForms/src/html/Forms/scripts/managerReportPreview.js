@@ -2,7 +2,12 @@
 // 132 ManagerReportPreviewForm: managerReportPreviewPersonal.index.html). The report's data, the sections' settings,
 // the recipients, the output folder, the report made through Word or PDF, and the dialogs that edit the data behind
 // the report (their answers come through window.externalObj, after which the report is read again).
-var report = {}, settings = {}, recipients = {};
+var report = {}, settings = {}, recipients = {}, personal = false;
+
+// The bridge's answers are JSON, or plain text where it gives a path or a message.
+function data(text) {
+    try { return parse(text); } catch (e) { return text; }
+}
 
 function say(id, value) {
     el(id).innerHTML = '';
@@ -19,11 +24,16 @@ function printTable(value) {
     return '<table border="1">' + rows + '</table>';
 }
 
+// The personal preview (ManagerReportPreviewForm) gives its content by sections; the other reads the report whole
+// and the two registries in the background.
 function loadReport() {
-    report = parse(ext.GetViewContent(el('date').value)) || {};
-    el('report').innerHTML = printTable(parse(ext.GetHeaderInfo())) + printTable(report) +
-        printTable(parse(ext.GetCreditorRegistyContent())) + printTable(parse(ext.GetCurrentRegistryContent())) +
-        printTable(parse(ext.GetManagerSign()));
+    report = data(personal ? ext.GetContentModel() : ext.GetViewContent(el('date').value)) || {};
+    el('report').innerHTML = printTable(data(ext.GetHeaderInfo())) + printTable(report) + printTable(data(ext.GetManagerSign()));
+    if (!personal) {
+        var registry = function (text) { el('report').innerHTML += printTable(data(text)); };
+        answer(ext.GetCreditorRegistyContent(), registry);
+        answer(ext.GetCurrentRegistryContent(), registry);
+    }
     say('status', ext.GetReportStatus());
 }
 
@@ -35,11 +45,10 @@ function folder() {
 
 function previewStart() {
     el('mailOut').value = ext.GetMailOutNumber() || '';
-    el('folder').value = parse(ext.GetFoldersForReportDocs()) || '';
-    if (typeof el('folder').value !== 'string' || el('folder').value === '[object Object]') { el('folder').value = ''; }
-    settings = { sections: parse(ext.GetSectionsSettings()) };
+    el('folder').value = ext.GetFoldersForReportDocs() || '';
+    settings = { sections: data(ext.GetSectionsSettings()) };
     fields('settings', settings);
-    recipients = { list: parse(ext.GetDefaultSelectedRecipients()) || [] };
+    recipients = { list: data(ext.GetDefaultSelectedRecipients()) || [] };
     fields('recipients', recipients);
     say('options', ext.GetReportPreviewOptions());
     loadReport();
@@ -48,7 +57,7 @@ function previewStart() {
     actions('dialogs', ['OpenManagerProps', 'OpenContactForm', 'OpenManagerProcedurePropsMainTab', 'OpenManagerProcedurePropsMainTabRestructuring',
         'OpenManagerProcedurePropsInventoryInfo', 'OpenManagerProcedurePropsEstimateInfo', 'OpenManagerProcedurePropsRegistryOwner',
         'OpenManagerProcedurePropsManagerTeamTab', 'OpenManagerProcedurePropsAppealsTab', 'OpenManagerProcedurePropsMeasureTab',
-        'OpenManagerProcedurePropsRegistrySummary', 'OpenManagerProcedurePropsMemoTab', 'OpenSuggestionVUForm', 'EditFAResults',
+        'OpenManagerProcedurePropsRegistrySummary', 'OpenManagerProcedurePropsMemoTab', 'EditFAResults',
         'OperCreditorRegistryDataAboutTK', 'OpenDebtorProps', 'OpenDateReport', 'OpenDebtorPropsAccountsTab', 'OpenDebtorPropsPhysicalTab',
         'OpenDebtorBankCards', 'OpenManagerReportAttachedDocsForm', 'OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor',
         'OpenFormInfoAboutFADebtorPhysical', 'OpenFormRestructuringPlanInfo', 'OpenSubsidiaryForm', 'OpenDebtorWorkersProps',
@@ -56,6 +65,7 @@ function previewStart() {
     actions('sections', ['OpenAccountingSummarySection', 'OpenCreditorRegistrySection', 'OpenBankruptEstateSection',
         'OpenBankruptEstatePersonalSection', 'OpenCurrentClaimsSection', 'OpenCreditorMeetingSection', 'OpenDebtorDebtsSection',
         'OpenActionsSection', 'OpenMailsSection']);
+    if (!personal) { actions('dialogs', ['OpenSuggestionVUForm'], reload); }
     if (ext.GetOpenMassReportVisibility()) { actions('sections', ['OpenMassReportForm'], reload); }
     button('recipientButtons', 'Выбрать получателей', function () { ext.OnClickSelectDocumentRecipient(); });
     button('recipientButtons', 'Карточка получателя', function () {
