@@ -1,0 +1,94 @@
+// Shared by the four meeting pages of Assembly/ (132/140 AssemblyContentView; the section picks the page and the
+// meeting kind: index.basic creditors, index.comm committee, index.worker workers, index.developer building
+// creditors). The meetings of the procedure, the chosen meeting edited and saved, its participants, representatives,
+// agenda and documents (notices, bulletins, vote list, envelopes, PDF), the EFRSB messages and the data mart copy.
+var meeting = null, meetings = [];
+
+function say(value) {
+    el('answer').innerHTML = '';
+    el('answer').appendChild(document.createTextNode(value == null ? '' : (typeof value === 'string' ? value : JSON.stringify(value))));
+}
+
+function meetingDate() { return meeting ? String(meeting.AssemblyDate || meeting.assemblyDate || meeting.датаСобрания || '') : ''; }
+function meetingId() { return meeting ? String(meeting.Id || meeting.id || meeting.AssemblyId || meeting.assemblyId || '') : ''; }
+
+function loadMeetings() {
+    meetings = parse(ext.GetAssemblyListByManProcByType()) || parse(ext.GetAssembliesByManProc()) || [];
+    table('meetings', meetings, function (m) {
+        meeting = parse(ext.GetAssemblyJsonByIdAndSetAssemblyCacheInAMA(String(m.Id || m.id || m.AssemblyId || m.assemblyId))) || m;
+        fields('meeting', meeting);
+        el('inReport').checked = !!ext.GetShowInManagerReportValue(meetingId());
+    });
+}
+
+// The participants of the meeting's kind, for the notices and the bulletins.
+function participants() {
+    if (meetingKind === 'worker') { return parse(ext.GetWorkersForNotification(meetingDate())) || []; }
+    return parse(ext.GetCreditorsForNotification(meetingDate())) || [];
+}
+
+function assemblyStart() {
+    el('phone').appendChild(document.createTextNode(ext.GetDebtorName() + ', ' + ext.GetDebtorAddress() + '; ' + ext.GetManagerWorkAddress() + ', ' + ext.GetManagerPhone()));
+    loadMeetings();
+    el('inReport').onclick = function () { ext.SaveShowInManagerReportValue(el('inReport').checked, meetingId()); };
+    button('meetingButtons', 'Новое собрание', function () {
+        meeting = parse(ext.CreateNewAssembly(JSON.stringify({ AssemblyDate: '', Address: ext.GetCustomAddress('', false) }))) || {};
+        fields('meeting', meeting);
+        loadMeetings();
+    });
+    button('meetingButtons', 'Сохранить', function () { ext.UpdateMemberInfo(JSON.stringify(meeting)); ext.OnSaveAndGoToAgenda(false); });
+    button('meetingButtons', 'Удалить', function () { if (meeting) { ext.DeleteAssembly(); meeting = null; fields('meeting', {}); loadMeetings(); } });
+    button('meetingButtons', 'Инициатор', function () { say(ext.GetCreditorInitiatorFromLookup()); });
+    button('meetingButtons', 'Адрес собрания', function () { say(ext.GetCustomAddress(meetingDate(), true)); });
+    button('meetingButtons', 'Повестка', function () { say(ext.GetProceduresAgenda() + '\n' + ext.GetProcedureAgendaFull()); });
+    button('meetingButtons', 'Вопрос в отчёт', function () { ext.SetTrueShowInManagerReportValueIfAddedQuestion(JSON.stringify(meeting || {}), meetingId()); });
+    button('meetingButtons', 'Время приёма', function () {
+        var time = parse(ext.GetDefaultReceptionTimeJson()) || {};
+        ext.SetDefaultReceptionTime(String(time.begin || time.Begin || '10:00'), String(time.end || time.End || '17:00'));
+    });
+    button('meetingButtons', 'Выходные дни', function () { var d = new Date(); say(ext.GetHolidaysByDate(d.getFullYear(), d.getMonth() + 1)); });
+    actions('members', ['ContactAllLookup', 'ContactOneLookup', 'GetRepresentatives', 'GetSRO', 'GetDebtorHeir', 'GetPhysicFIOAndAddress',
+        'GetRosreestr', 'GetTemplatesByGroup', 'GetCountWorker', 'GetJudgeInfo', 'GetProcedureId'], say);
+    button('members', 'Участники', function () { say(participants()); });
+    button('members', 'Комитет кредиторов', function () { say(ext.GetCommCreditors(JSON.stringify(meeting || {}))); });
+    button('members', 'Представитель', function () {
+        var name = prompt('ФИО представителя', '');
+        if (name) { say(ext.CreateNewRepresentative(JSON.stringify({ name: name, assemblyId: meetingId() }))); }
+    });
+    button('members', 'Изменить контакт', function () { say(ext.EditContact(prompt('Участник (JSON)', '{}') || '{}')); });
+    button('members', 'Работники', function () { ext.OpenWorkerProps(); });
+    button('members', 'Росреестр в процедуре', function () { ext.CheckRosreestrInProcedure(); ext.SaveRosreestr(ext.GetRosreestr()); });
+    button('documents', 'Уведомления', function () { ext.GenerateNotify(JSON.stringify(participants())); });
+    button('documents', 'Уведомления пакетом', function () { ext.GenerateNotifyPackage(JSON.stringify(participants()), el('package').checked); });
+    button('documents', 'Уведомления в PDF', function () {
+        var folder = el('folder').value;
+        if (!ext.ValidatePath(folder)) { ext.AskAndCreateDirectory(folder); }
+        ext.SaveNotificationAsPDF(JSON.stringify(participants()), el('package').checked, JSON.stringify({ path: folder }));
+    });
+    button('documents', 'Бюллетени', function () { ext.GenerateBulletinPackage(JSON.stringify(participants()), true); });
+    button('documents', 'Лист голосования', function () { ext.GenerateVoteList(); });
+    button('documents', 'Конверты', function () { ext.PrintEnvelope(JSON.stringify(participants())); });
+    button('documents', 'Документ по шаблону', function () { ext.GenerateTemplateById(prompt('Шаблон', '') || '', ext.GetActionId(meetingId())); });
+    button('documents', 'Подпись', function () { say(ext.ShowDigitalSignatureDialog(el('folder').value)); });
+    button('documents', 'Выбрать папку', function () { el('folder').value = ext.OpenFolderDialog(el('folder').value) || el('folder').value; });
+    button('documents', 'Открыть папку', function () { ext.OpenFolder(el('folder').value); });
+    el('package').checked = !!ext.GetDocumentsGenerationType();
+    el('package').onclick = function () { ext.SetDocumentsGenerationType(el('package').checked); };
+    el('folder').value = ext.GetFoldersForNotificationDocs() || '';
+    button('efrsb', 'Сообщение о собрании', function () { say(ext.ElrolorSendAboutAssembly(JSON.stringify(meeting || {}))); });
+    button('efrsb', 'Сообщение о результатах', function () { say(ext.ElrolorSendAboutResults(JSON.stringify(meeting || {}))); });
+    button('efrsb', 'Коммерсантъ', function () { ext.OpenRequestContractKommersant(); });
+    say(ext.GetLinkEfrsbMessageText() + ' ' + ext.GetLinkEfrsbMessageResultText());
+    if (!ext.GetIsLocalDB() && ext.CheckDatamartConnection()) {
+        button('efrsb', 'На сайт', function () { say(ext.CreateNewAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
+        button('efrsb', 'Убрать с сайта', function () { say(ext.DeleteAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
+        button('efrsb', 'Открыть на сайте', function () { ext.OpenDatamartUrl(ext.GetBaseDatamartUrl() + ext.GetAuthForDatamartUrl()); });
+    }
+    if (!ext.GetSupportIsActive()) {
+        button('efrsb', 'Поддержка', function () { ext.MailToSupport(); });
+        button('efrsb', 'Активировать поддержку', function () { ext.ShowActivateSupport(); });
+    }
+    button('efrsb', 'Справка', function () { ext.OpenSupportLink(meetingId()); });
+    ext.UpdateIsFirstAssembly();
+    ext.OptWarn(JSON.stringify({ page: meetingKind, edition: ext.GetProductEdition(), lite: ext.GetIsLite() }));
+}
