@@ -28,6 +28,10 @@ function participants() {
 }
 
 function assemblyStart() {
+    document.body.innerHTML = '<div id="phone"></div><div id="meetings"></div><h4>Собрание</h4><div id="meeting"></div>' +
+        '<label><input type="checkbox" id="inReport"> в отчёт управляющего</label><div id="meetingButtons"></div>' +
+        '<h4>Участники</h4><div id="members"></div><h4>Документы</h4><label><input type="checkbox" id="package"> пакетом</label> ' +
+        '<label>Папка <input id="folder"></label><div id="documents"></div><h4>ЕФРСБ и сайт</h4><div id="efrsb"></div><pre id="answer"></pre>';
     el('phone').appendChild(document.createTextNode(ext.GetDebtorName() + ', ' + ext.GetDebtorAddress() + '; ' + ext.GetManagerWorkAddress() + ', ' + ext.GetManagerPhone()));
     loadMeetings();
     el('inReport').onclick = function () { ext.SaveShowInManagerReportValue(el('inReport').checked, meetingId()); };

@@ -44,6 +44,13 @@ function folder() {
 }
 
 function previewStart() {
+    document.body.innerHTML = '<div id="status"></div><label>Дата отчёта <input id="date"></label> ' +
+        '<label>Исходящий № <input id="mailOut"></label> <label><input type="checkbox" id="sign" checked> подпись управляющего</label> ' +
+        '<label>Папка <input id="folder"></label><div id="folderButtons"></div><div id="report"></div>' +
+        (personal ? '<h4>Разделы отчёта</h4><div id="parts"></div>' : '') +
+        '<h4>Разделы</h4><div id="settings"></div><div id="sections"></div><h4>Получатели</h4><div id="recipients"></div>' +
+        '<div id="recipientButtons"></div><h4>Данные отчёта</h4><div id="dialogs"></div><pre id="options"></pre><pre id="answer"></pre>' +
+        '<div id="buttons"></div>';
     el('mailOut').value = ext.GetMailOutNumber() || '';
     el('folder').value = ext.GetFoldersForReportDocs() || '';
     settings = { sections: data(ext.GetSectionsSettings()) };
