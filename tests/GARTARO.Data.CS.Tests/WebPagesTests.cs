@@ -1,12 +1,13 @@
 using System.IO;
 using System.Linq;
+using GARTARO.Data.CS.Documents.HtmlToDocument;
 using GARTARO.Data.CS.EFRSB.Forms;
 using OBVEVO.WebForms.Helpers;
 using Xunit;
 
 /// <summary>
 /// The pages 032's forms and tabs open, each resolved as the form resolves it (081's PathHelper under the
-/// program folder), are in the build output.
+/// program folder), and the document generator's page, header, styles and template are in the build output.
 /// </summary>
 public class WebPagesTests
 {
@@ -24,6 +25,11 @@ public class WebPagesTests
             "workCalendar.index.html",
         };
 
-        Assert.Empty(pages.Where(page => !File.Exists(PathHelper.GetPath(page))));
+        var files = pages.Select(PathHelper.GetPath).Concat(new[]
+        {
+            HtmlDocPathHelper.PathToDocGenerator, HtmlDocPathHelper.DefaultHeaderForWord, HtmlDocPathHelper.DefaultStylesForWord, HtmlDocPathHelper.ExtractFundBuilding,
+        });
+
+        Assert.Empty(files.Where(file => !File.Exists(file)));
     }
 }
