@@ -12,6 +12,7 @@ Imports OBVEVO.Data
 ''' PostgreSQL database made from the schema (server from AMA_TEST_PG*); and in this process the start's steps that run
 ''' without WPF, on that database.
 ''' </summary>
+<Collection("database")>
 Public Class StartTests
     Implements IDisposable
 
