@@ -559,6 +559,18 @@ Namespace ManagerProcedureForms
         End Sub
 
         ''' <summary>
+        ''' Loads the step, shows its documents with the caller's document chosen and loads that
+        ''' document's parameters; the caller's callback then fills them, before anything is generated.
+        ''' </summary>
+        Private Sub OnFormLoad(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+            LoadAction()
+            State.Init(_documentItems, ItemId)
+            ehDocs.Child = State
+            AddHandler State.State.OnChangeCurrentItem, AddressOf ReloadParamGrid
+            ReloadParamGrid()
+        End Sub
+
+        ''' <summary>
         ''' Loads the step, its documents and its archive, and fills the form.
         ''' </summary>
         Private Sub LoadAction()

@@ -403,6 +403,18 @@ Namespace CreditorClaims
 #Region "Содержание формы. Общие методы"
 
         ''' <summary>
+        ''' Loads the form, shows its documents with the caller's document chosen and loads that
+        ''' document's parameters; the caller's callback then fills them, before anything is generated.
+        ''' </summary>
+        Private Sub OnFormLoad(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+            LoadForm()
+            _state.Init(ActionEntries, DocumentId)
+            ehDocs.Child = _state
+            AddHandler _state.State.OnChangeCurrentItem, AddressOf RefreshDocumentTab
+            RefreshDocumentTab()
+        End Sub
+
+        ''' <summary>
         ''' IsLoading stays True for the whole load. IsLoaded is set before the archive and details
         ''' are read.
         ''' </summary>
