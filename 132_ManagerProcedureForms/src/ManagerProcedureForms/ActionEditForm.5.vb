@@ -568,6 +568,7 @@ Namespace ManagerProcedureForms
             ehDocs.Child = State
             AddHandler State.State.OnChangeCurrentItem, AddressOf ReloadParamGrid
             ReloadParamGrid()
+            _onCompleted?.Invoke(Me)
         End Sub
 
         ''' <summary>

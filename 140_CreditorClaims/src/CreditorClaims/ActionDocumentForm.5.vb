@@ -412,6 +412,7 @@ Namespace CreditorClaims
             ehDocs.Child = _state
             AddHandler _state.State.OnChangeCurrentItem, AddressOf RefreshDocumentTab
             RefreshDocumentTab()
+            _onCompleted?.Invoke(Me)
         End Sub
 
         ''' <summary>
