@@ -567,6 +567,9 @@ Namespace ManagerProcedureForms
             State.Init(_documentItems, ItemId)
             ehDocs.Child = State
             AddHandler State.State.OnChangeCurrentItem, AddressOf ReloadParamGrid
+            _sorter = New DocumentGridView(ctlParamGrid.Grid)
+            _uiController = New DocumentGridController(_sorter, AddressOf EditSelectedParam)
+            _gridSettings = OBVEVO.Common.CS.UI.Helpers.GridHelper.FillGridSettings(New OBVEVO.Common.CS.USettings.GridSettings("DocumentParams", "", "", True), _sorter.DefaultColumns)
             ReloadParamGrid()
             _onCompleted?.Invoke(Me)
         End Sub

@@ -411,6 +411,9 @@ Namespace CreditorClaims
             _state.Init(ActionEntries, DocumentId)
             ehDocs.Child = _state
             AddHandler _state.State.OnChangeCurrentItem, AddressOf RefreshDocumentTab
+            _reportState = New DocumentGridView(ctlParamGrid.Grid)
+            ParamGridController = New DocumentGridController(_reportState, AddressOf EditParameterValue)
+            ParamGridSettings = OBVEVO.Common.CS.UI.Helpers.GridHelper.FillGridSettings(New OBVEVO.Common.CS.USettings.GridSettings("DocumentParams", "", "", True), _reportState.DefaultColumns)
             RefreshDocumentTab()
             _onCompleted?.Invoke(Me)
         End Sub
