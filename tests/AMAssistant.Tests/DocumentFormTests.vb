@@ -1,0 +1,95 @@
+Imports OBVEVO.Common
+Imports OBVEVO.Data
+Imports OBVEVO.Data.BO
+Imports OBVEVO.Reports
+Imports OBVEVO.UIBase
+
+''' <summary>
+''' Printing a document from the document forms (132 ActionEditForm, 140 ActionDocumentForm). Both forms hold WPF's
+''' ElementHost, so Mono cannot load their type, let alone create or show them (README, "Not runnable here"); this runs
+''' the steps of their Load, of the completion callback and of "Сформировать" through the code those steps call, in
+''' their order, on a procedure whose action has one document: 098's report.xsl, a form of 098's templates.
+''' </summary>
+<Collection("database")>
+Public Class DocumentFormTests
+    Implements IDisposable
+
+    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _manProcId As Guid = Guid.NewGuid()
+    Private ReadOnly _managerId As Guid = Guid.NewGuid()
+    Private ReadOnly _deptorId As Guid = Guid.NewGuid()
+    Private ReadOnly _creditorId As Guid = Guid.NewGuid()
+    Private ReadOnly _actionId As Guid = Guid.NewGuid()
+    Private ReadOnly _documentId As Guid = Util.ConvertLongToGuid(900101)
+    Private ReadOnly _procedureId As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)
+
+    Private Shared Sub Execute(sql As String, ParamArray values As Object())
+        Using command = DB.g_Connection.CreateCommand()
+            command.CommandText = sql
+            For i = 0 To values.Length - 1
+                Dim parameter = command.CreateParameter()
+                parameter.ParameterName = "@p" & i
+                parameter.Value = values(i)
+                command.Parameters.Add(parameter)
+            Next
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Public Sub New()
+        Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", _deptorId)
+        Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
+        Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES (@p0, @p1, @p2, @p3)", _manProcId, _managerId, _procedureId, _deptorId)
+        Execute("INSERT INTO Contact (contact_id, type_id, lastname, inn) VALUES (@p0, @p1, 'ПАО Банк', '7700000001')", _creditorId, DBCommon.GetGuid(DBCommon.ContactType.Company))
+        Execute("INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Уведомление кредитора', 'report.xsl', 'html', @p1, false, false)", _documentId, CInt(DBCommon.DocumentType.Request))
+        Execute("INSERT INTO ActionDocument (action_id, document_id, procedure_id) VALUES (@p0, @p1, @p2)", _actionId, _documentId, _procedureId)
+        Execute("INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES ('Кредитор', 1, 'custom', 'creditor.name', @p0, true)", Util.ConvertLongToGuid(900102))
+        Execute("INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", _documentId, Util.ConvertLongToGuid(900102))
+        ' The lookups' shared filters, which the program registers before any lookup opens; the "creditor" row's dialog is one.
+        ManagerProcedureForms.LookupFilterRegistry.RegisterFilters()
+    End Sub
+
+    ''' <summary>
+    ''' Load: the action's documents (LoadDocumentItems), the parameter grid with its view, controller and columns, filled
+    ''' with the chosen document's parameters (ReloadParamGrid); the callback: the meeting's creditors written into
+    ''' "creditor" through MasterDialogs.SetList (ShowIdListDialog, as MessageObjectCommand's callback calls it);
+    ''' "Сформировать": the document made from those parameters (GenerationBO.GenerateDocument2, as DocumentGenerationService
+    ''' calls it).
+    ''' </summary>
+    <Fact>
+    Public Sub TheCallbacksCreditorFillsTheLoadedParametersAndReachesTheDocument()
+        Assert.Contains(_documentId, DocumentBO.GetDocListByAction(_procedureId, _actionId).Document.Select(Function(d) d.document_id))
+
+        Using grid As New BaseXceedListControl(), main As New System.Windows.Forms.Form()
+            GAppContext.Instance.MainForm = main
+            Dim view As New CreditorClaims.DocumentGridView(grid.Grid)
+            Dim controller As New CreditorClaims.DocumentGridController(view, Nothing)
+            Dim columns = OBVEVO.Common.CS.UI.Helpers.GridHelper.FillGridSettings(New OBVEVO.Common.CS.USettings.GridSettings("DocumentParams", "", "", True), view.DefaultColumns)
+            Dim context As New GenerationContext()
+            Dim generator As New DocumentGenerator(_documentId, _manProcId, _managerId, _procedureId, _deptorId, _actionId, Util.ConvertLongToGuid(1), False, False)
+            generator.PrepareParameters(_documentId)
+            context.paramCache.Merge(generator.Params)
+            context.paramCache.Props.DefaultView.RowFilter = "visible=True"
+            context.paramCache.Props.DefaultView.Sort = "datasource,dataname"
+            grid.DataLoad(columns, controller, context.paramCache.Props.DefaultView, False)
+            grid.EndLoading()
+            grid.RefreshView()
+            Assert.Equal("creditor.name", grid.Grid.DataRows(0).Cells("dataname").Value)
+
+            Dim dialogs As New MasterDialogs(context, generator, _manProcId, _managerId, _procedureId, _deptorId, 0, CStr(grid.Grid.DataRows(0).Cells("value").Value), grid.Grid, False)
+            dialogs.SetList("creditor", _creditorId, New List(Of Guid) From {_creditorId})
+            dialogs.Dialog.Close()
+            Assert.Equal("ПАО Банк", grid.Grid.DataRows(0).Cells("value").Value)
+
+            ' The program's option "documents in HTML": Word's stand-in would save the document, but under Mono the release
+            ' that follows (Marshal.ReleaseComObject, ComBO.HtmlToWord2) refuses an object that is not COM's.
+            Settings.Instance.AGenerateDocsInHtml = True
+            Dim made = BO.GenerationBO.GenerateDocument2(DocumentBO.GetRowById(_documentId), generator, context.paramCache.Props)
+            Assert.Contains("ПАО Банк", File.ReadAllText(made))
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _database.Dispose()
+    End Sub
+End Class
