@@ -81,11 +81,12 @@ Public Class DocumentFormTests
             dialogs.Dialog.Close()
             Assert.Equal("ПАО Банк", grid.Grid.DataRows(0).Cells("value").Value)
 
-            ' The program's option "documents in HTML": Word's stand-in would save the document, but under Mono the release
-            ' that follows (Marshal.ReleaseComObject, ComBO.HtmlToWord2) refuses an object that is not COM's.
+            ' The program's option "documents in HTML" keeps the document readable here; then Word (the stand-in) saves it as .doc.
             Settings.Instance.AGenerateDocsInHtml = True
             Dim made = BO.GenerationBO.GenerateDocument2(DocumentBO.GetRowById(_documentId), generator, context.paramCache.Props)
             Assert.Contains("ПАО Банк", File.ReadAllText(made))
+            Settings.Instance.AGenerateDocsInHtml = False
+            Assert.True(File.Exists(BO.ComBO.HtmlToWord2(made)))
         End Using
     End Sub
 

@@ -569,7 +569,7 @@ Public Class ComBO
                     Catch
                     End Try
 
-                    If doc IsNot Nothing Then
+                    If doc IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(doc) Then
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(doc)
                     End If
                     doc = Nothing
@@ -585,7 +585,7 @@ Public Class ComBO
                     Catch
                     End Try
 
-                    If wordapp IsNot Nothing Then
+                    If wordapp IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(wordapp) Then
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(wordapp)
                     End If
                     wordapp = Nothing
