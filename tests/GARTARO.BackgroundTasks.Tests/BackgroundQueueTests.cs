@@ -73,4 +73,10 @@ public class BackgroundQueueTests : IClassFixture<GartaroDatabase>
         Assert.Equal("<h1>Отчёт</h1><p>ООО Сигма: 2</p>",
             ManagerReportAU.GetHtmlTemplate(script, "{\"debtor\":\"ООО Сигма\",\"claims\":[1,2]}"));
     }
+
+    [Fact]
+    public void The_all_tasks_tab_page_is_in_the_build_output()
+    {
+        Assert.True(File.Exists(new GARTARO.BackgroundTasks.Tabs.TabAllTasksExternal(null).TabHtmlURI.LocalPath));
+    }
 }

@@ -138,11 +138,7 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
     [Fact]
     public async Task Generation_job_makes_the_procedures_Word_report_and_stores_it_for_editing()
     {
-        // The report template script, as the program's html folder holds it beside the console.
-        var scripts = Path.Combine(AppContext.BaseDirectory, "html", "Forms", "BackgroundTasks", "scripts");
-        Directory.CreateDirectory(scripts);
-        File.WriteAllText(Path.Combine(scripts, "managerReportAU.js"), "define([], function() { return { GetReportAuTemplateData: function(data) {" +
-            " return '<html><head><style></style></head><body><p>' + data.reportModel.Должник.Наименование + '</p></body></html>'; } }; });");
+        // The report is rendered by the template script the program ships (html/Forms/BackgroundTasks/scripts/managerReportAU.js).
         var store = FileStore();
         var author = Guid.NewGuid();
         var manproc = PersonalProcedure();
@@ -156,7 +152,10 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
         Assert.Equal(1L, _db.Scalar("SELECT count(*) FROM Report WHERE manproc_id = @p", ("p", manproc)));
         var fileName = (string)_db.Scalar("SELECT file_name FROM Report WHERE manproc_id = @p AND status = '1'", ("p", manproc));
         Assert.EndsWith("кв_Иванов_ИИ_РИ", fileName);
-        Assert.Single(Directory.GetFiles(store, fileName + ".doc", SearchOption.AllDirectories));
+        // Word (the stand-in) saves the rendered page as a Word document.
+        using (var report = new System.IO.Compression.ZipArchive(File.OpenRead(Assert.Single(Directory.GetFiles(store, fileName + ".doc", SearchOption.AllDirectories)))))
+        using (var body = new StreamReader(report.GetEntry("word/document.xml").Open()))
+            Assert.Contains("Иванов Иван Иванович", body.ReadToEnd());
     }
 
     [Fact]
