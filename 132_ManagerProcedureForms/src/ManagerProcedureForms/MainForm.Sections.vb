@@ -74,10 +74,12 @@ Partial Public Class MainController
             ' Every subsection method assigns ContentView before calling this. If it is Nothing,
             ' nothing is shown and IsFirstLoading stays True.
             If .ContentView IsNot Nothing Then
-                If TypeOf .ContentView Is GridSectionControl Then
+                If TypeOf .ContentView Is ExtGridControl Then
                     ' Only grid views raise selection changes. Each new grid view gets its own
                     ' handler, so the action menu follows the rows selected in it.
                     AddHandler .GridContentView.ChangedSelectedRows, AddressOf OnSelectedRowsChanged
+                ElseIf TypeOf .ContentView Is GridSectionControl Then
+                    AddHandler CType(.ContentView, GridSectionControl).ChangedSelectedRows, AddressOf OnSelectedRowsChanged
                 End If
 
                 ' The menus are refreshed after the control is shown, using the controller of the
@@ -454,7 +456,7 @@ Partial Public Class MainController
 
     Public Sub ShowMassaAllByGroupSection()
         AMAState.CurrentSection = "MassaAllSectionByGroup"
-        m_Inst = New EstateController(View)
+        m_Inst = New ItemsActionsView(View)
         AMAState.MassaAllSectionKey = "MassaAllSectionByGroup"
         AMAState.ContentView = New GroupMassaGrid()
         LoadContentView()
@@ -462,7 +464,7 @@ Partial Public Class MainController
 
     Public Sub ShowMassaAllByListSection()
         AMAState.CurrentSection = "MassaAllSectionByList"
-        m_Inst = New EstateController(View)
+        m_Inst = New ItemsActionsCompactView(View)
         AMAState.MassaAllSectionKey = "MassaAllSectionByList"
         AMAState.ContentView = New ListMassaGrid()
         LoadContentView()
@@ -687,9 +689,9 @@ Partial Public Class MainController
 
 
     Public Sub OpenPostalLettersUtility()
-        Dim MIRENORAppPath As String = Nothing
+        Dim MIRENORAppPath As String = String.Empty
         Try
-            Dim IsInstalPath As String = Microsoft.Win32.Registry.GetValue(String.Format("HKEY_LOCAL_MACHINE\SOFTWARE\{0}\Утилита подготовки писем для Почты России\", "ООО_LORDATEC"), "InstallRoot", String.Empty).ToString()
+            Dim IsInstalPath As String = CStr(Microsoft.Win32.Registry.GetValue(String.Format("HKEY_LOCAL_MACHINE\SOFTWARE\{0}\Утилита подготовки писем для Почты России\", "ООО_LORDATEC"), "InstallRoot", String.Empty))
             If Not String.IsNullOrEmpty(IsInstalPath) Then
                 ' Дополняем путь до файла значением из реестра
                 IsInstalPath = IO.Path.Combine(IsInstalPath, "MIRENOR.App.exe")
