@@ -58,8 +58,20 @@ function saveTo() {
     return { saveAsOne: $('saveAsOne').checked, saveAsZip: $('saveAsZip').checked, openAfterSave: true, pathToSave: $('path').value,
         extension: $('extension').value, certificate: $('certificate').value, addToMailOut: $('addToMailOut').checked };
 }
-// The output buttons and settings common to both pages.
+// The output buttons and settings common to both pages, put into the page's #outputs.
+var outputsHtml = '<fieldset><legend>Настройки</legend>'
+    + '<label><input type="checkbox" id="isAttachManagerSign"> подпись управляющего</label> <label><input type="checkbox" id="isAttachDebtorPassportCopy"> копия паспорта должника</label>'
+    + '<label><input type="checkbox" id="isAttachCourtAct"> судебный акт</label> <label><input type="checkbox" id="isHighlightData"> выделять данные</label> <button id="saveSettings">Сохранить настройки</button></fieldset>'
+    + '<fieldset><legend>Сохранение</legend>'
+    + 'Папка <input id="path" size="50"> <button id="choose">Выбрать</button> <button id="open">Открыть</button>'
+    + '<select id="extension"><option>.doc</option><option>.docx</option><option>.pdf</option></select>'
+    + '<label><input type="checkbox" id="saveAsOne"> одним файлом</label> <label><input type="checkbox" id="saveAsZip"> архивом</label>'
+    + '<label><input type="checkbox" id="addToMailOut" checked> в исходящие</label> <input id="certificate" placeholder="сертификат" readonly> <button id="sign">Подписать ЭП</button></fieldset>'
+    + '<div><button id="save">Сохранить</button> <button id="print">Печать</button> <button id="mailOut">В исходящие</button> <button id="envelopes">Конверты</button>'
+    + '<button id="kind">Тип запросов</button> <button id="debtor">Карточка должника</button> <button id="courtDoc">Судебный акт</button> <button id="close">Закрыть</button></div>'
+    + '<pre id="log"></pre>';
 function outputs() {
+    $('outputs').innerHTML = outputsHtml;
     var s = info.settings || {};
     ['isAttachManagerSign', 'isAttachDebtorPassportCopy', 'isAttachCourtAct', 'isHighlightData'].forEach(function (k) { $(k).checked = !!s[k]; });
     $('path').value = ext.GetDefaultPath();
