@@ -94,7 +94,14 @@ Public Class MainWindowTests
 
         Dim window As New Thread(Sub()
                                      TaskScheduler.Instance.OnTasksTick(Nothing, EventArgs.Empty)
-                                     TaskScheduler.Instance.WaitUntilIdle()
+                                     ' A worker may add a task while the list is read (NewsPoller's ScheduleCheckTasks): then read it again.
+                                     Do
+                                         Try
+                                             TaskScheduler.Instance.WaitUntilIdle()
+                                             Exit Do
+                                         Catch ex As InvalidOperationException
+                                         End Try
+                                     Loop
                                  End Sub) With {.IsBackground = True}
         window.SetApartmentState(ApartmentState.STA)
         window.Start()
