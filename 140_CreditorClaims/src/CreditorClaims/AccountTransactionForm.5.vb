@@ -149,8 +149,8 @@ Partial Public Class AccountTransactionForm
                         linkOpenClaim.Visible = True
                     End If
                 End If
-            Case DBCommon.AccountingTypeEnum.Correction, DBCommon.AccountingTypeEnum.Outcome
-                If _accountingType = DBCommon.AccountingTypeEnum.Correction Then
+            Case DBCommon.AccountingTypeEnum.Income, DBCommon.AccountingTypeEnum.Outcome
+                If _accountingType = DBCommon.AccountingTypeEnum.Income Then
 
                     Dim accountCategories As AccountDS
                     lblCategory.Text = "Источник поступления:"
@@ -570,7 +570,7 @@ Partial Public Class AccountTransactionForm
 
 
         Select Case _accountingType
-            Case DBCommon.AccountingTypeEnum.Correction
+            Case DBCommon.AccountingTypeEnum.Income
                 pvAccountTarget.ControlValidate(_validationContext.ValidateRequired(Me.cmbAccountTarget))
                 ValidateAccountCombo(_validationContext, cmbDebtorAccountTarget)
             Case DBCommon.AccountingTypeEnum.Outcome

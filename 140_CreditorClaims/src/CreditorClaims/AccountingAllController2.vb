@@ -152,9 +152,9 @@ Public Class AccountingAllController2
                 Me.EditOutcome(transactionId)
             Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Transfer
                 Me.EditTransfer(transactionId)
-            ' Loss rows open the account dialog instead of a transaction form, and refresh
+            ' Opening balance rows open the account dialog instead of a transaction form, and refresh
             ' whatever the dialog returns. Other types not listed here do nothing.
-            Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Correction
+            Case OBVEVO.Data.DBCommon.AccountingTypeEnum.Zero
                 Dim accountId As Guid = Me.AMAState.CurrentRow("account_id")
                 Dim accountForm As New AccountGroupForm2(accountId, Me.AMAState.ManProcId)
                 accountForm.ShowDialog()

@@ -60,7 +60,7 @@ Public Class AccountingController
             If Not Me.AMAState.CurrentRow Is Nothing Then
                 Return CInt(Me.AMAState.CurrentRow("transaction_type")) = DBCommon.AccountingTypeEnum.Income OrElse _
                 CInt(Me.AMAState.CurrentRow("transaction_type")) = DBCommon.AccountingTypeEnum.Outcome OrElse _
-                CInt(Me.AMAState.CurrentRow("transaction_type")) = DBCommon.AccountingTypeEnum.Correction
+                CInt(Me.AMAState.CurrentRow("transaction_type")) = DBCommon.AccountingTypeEnum.Transfer
             End If
             Return False
         End Get
@@ -104,7 +104,7 @@ Public Class AccountingController
                 ' otherwise the command stays disabled.
                 If Me.AMAState.SelectedRows.Count > 0 AndAlso Me.AMAState.SelectedRows(0).GetType Is GetType(AccountingSummaryRow) Then
                     Dim outcomeRows = (From accountroship As AccountingSummaryRow In Me.AMAState.SelectedRows
-                                       Where accountroship.transaction_type = DBCommon.AccountingTypeEnum.Outcome OrElse accountroship.transaction_type = DBCommon.AccountingTypeEnum.Correction).ToList()
+                                       Where accountroship.transaction_type = DBCommon.AccountingTypeEnum.Outcome OrElse accountroship.transaction_type = DBCommon.AccountingTypeEnum.Transfer).ToList()
                     ' Enabled when at least one selected outcome or transfer is unconfirmed.
                     ' Example: two confirmed outcomes plus an income leave it disabled.
                     FlagEnabled = outcomeRows.Count > 0 AndAlso outcomeRows.Any(Function(accountroship) Not accountroship.outcome_is_confirmed)
@@ -505,7 +505,7 @@ Public Class AccountingController
         End If
 
         GoogleAnalytics.Instance().SendAction("Регистрация нового переноса ДС", AnalyticsSectionName, "Новый перенос ДС")
-        DocCommandsSelectAccount(Guid.Empty, DBCommon.AccountingTypeEnum.Correction)
+        DocCommandsSelectAccount(Guid.Empty, DBCommon.AccountingTypeEnum.Transfer)
     End Sub
 
     Private Sub DocCommandsAccountTransactionProps()
@@ -514,7 +514,7 @@ Public Class AccountingController
             Select Case CType(Me.AMAState.CurrentRow("transaction_type"), DBCommon.AccountingTypeEnum)
                 Case DBCommon.AccountingTypeEnum.Outcome
                     GoogleAnalytics.Instance().SendAction("Свойства расхода", AnalyticsSectionName, "Свойства расхода")
-                Case DBCommon.AccountingTypeEnum.Correction
+                Case DBCommon.AccountingTypeEnum.Transfer
                     GoogleAnalytics.Instance().SendAction("Свойства переноса ДС", AnalyticsSectionName, "Свойства переноса ДС")
                 Case DBCommon.AccountingTypeEnum.Income
                     GoogleAnalytics.Instance().SendAction("Свойства дохода", AnalyticsSectionName, "Свойства дохода")
@@ -545,7 +545,7 @@ Public Class AccountingController
             Select Case CType(Me.AMAState.CurrentRow("transaction_type"), DBCommon.AccountingTypeEnum)
                 Case DBCommon.AccountingTypeEnum.Outcome
                     GoogleAnalytics.Instance().SendAction("Клонирование расхода", AnalyticsSectionName, "Клонирование расхода")
-                Case DBCommon.AccountingTypeEnum.Correction
+                Case DBCommon.AccountingTypeEnum.Transfer
                     GoogleAnalytics.Instance().SendAction("Клонирование переноса ДС", AnalyticsSectionName, "Клонирование переноса ДС")
                 Case DBCommon.AccountingTypeEnum.Income
                     GoogleAnalytics.Instance().SendAction("Клонирование дохода", AnalyticsSectionName, "Клонирование дохода")
@@ -584,7 +584,7 @@ Public Class AccountingController
         'Находим строки для подтверждения
         Dim SelVerifyRows = (From accountRow As AccountingSummaryRow In Me.AMAState.SelectedRows
                              Where Not accountRow.outcome_is_confirmed AndAlso (accountRow.transaction_type = DBCommon.AccountingTypeEnum.Outcome OrElse _
-                                   accountRow.transaction_type = DBCommon.AccountingTypeEnum.Correction)).ToList()
+                                   accountRow.transaction_type = DBCommon.AccountingTypeEnum.Transfer)).ToList()
 
         'Получаем имя контрагента
         Dim FirstPayer As String = String.Empty
@@ -621,7 +621,7 @@ Public Class AccountingController
                 transaction = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
                 For Each accData As AccountingSummaryRow In SelVerifyRows
                     If Not accData.outcome_is_confirmed Then
-                        If (accData.transaction_type = DBCommon.AccountingTypeEnum.Outcome OrElse accData.transaction_type = DBCommon.AccountingTypeEnum.Correction) Then
+                        If (accData.transaction_type = DBCommon.AccountingTypeEnum.Outcome OrElse accData.transaction_type = DBCommon.AccountingTypeEnum.Transfer) Then
                             Dim OpId As Guid = CType(accData("transaction_id"), Guid)
                             Dim AcctrensDs As AccountDS = BO.AccountTransactionBO.GetById(OpId, transaction)
 
@@ -740,8 +740,8 @@ Public Class AccountingController
         Dim accountTransactionDs As AccountDS = Nothing
         'Если среди выбранных есть перенос, получаем все переносы процедуры
         For Each accountingdsa As DataRow In Me.AMAState.SelectedRows
-            If Not accountingdsa("transaction_type") Is Nothing AndAlso CType(accountingdsa("transaction_type"), Integer) = DBCommon.AccountingTypeEnum.Correction Then
-                accountTransactionDs = BO.AccountTransactionBO.GetByManprocIdTransactionType(Me.AMAState.ManProcId, DBCommon.AccountingTypeEnum.Correction)
+            If Not accountingdsa("transaction_type") Is Nothing AndAlso CType(accountingdsa("transaction_type"), Integer) = DBCommon.AccountingTypeEnum.Transfer Then
+                accountTransactionDs = BO.AccountTransactionBO.GetByManprocIdTransactionType(Me.AMAState.ManProcId, DBCommon.AccountingTypeEnum.Transfer)
                 Exit For
             End If
         Next
@@ -766,7 +766,7 @@ Public Class AccountingController
                 ' AccountTransactionRow, not a grid row, which is why later code checks
                 ' Table.Columns.Contains before reading cur_claim_id, debtor_debt_id or
                 ' account_name.
-                If CType(accData("transaction_type"), Integer) = DBCommon.AccountingTypeEnum.Correction AndAlso Not accData("merge_id") Is Nothing Then
+                If CType(accData("transaction_type"), Integer) = DBCommon.AccountingTypeEnum.Transfer AndAlso Not accData("merge_id") Is Nothing Then
                     Dim mergeId As New Guid(CStr(accData("merge_id")))
 
                     Dim accCorrection = accountTransactionDs.AccountTransaction.Where(Function(rec) Not rec.Ismerge_idNull AndAlso rec.merge_id = mergeId).FirstOrDefault(Function(rec) rec.transaction_id <> transactionId)
@@ -1197,7 +1197,7 @@ Public Class AccountingController
         Dim selectedRows As List(Of AccountingSummaryRow) = Me.AMAState.SelectedRows.Cast(Of AccountingSummaryRow)().ToList()
 
         Dim rows As List(Of AccountingSummaryRow) = (From row As AccountingSummaryRow In selectedRows
-                                                    Where row.Istransaction_typeNull = False AndAlso (row.transaction_type = DBCommon.AccountingTypeEnum.Correction OrElse row.transaction_type = DBCommon.AccountingTypeEnum.Outcome)).ToList()
+                                                    Where row.Istransaction_typeNull = False AndAlso (row.transaction_type = DBCommon.AccountingTypeEnum.Transfer OrElse row.transaction_type = DBCommon.AccountingTypeEnum.Outcome)).ToList()
 
         If Not rows.Any Then
             Alert.Info(Me.AMAState.MainForm, "Для формирования авансового отчета выберите расходы.")
