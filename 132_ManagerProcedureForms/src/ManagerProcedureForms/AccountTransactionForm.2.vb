@@ -45,7 +45,7 @@ Partial Public Class AccountTransactionForm
     ''' CreditorClaims.AccountTransactionForm finds it).
     ''' </summary>
     Private Function HasLinkedOutcome(row As CreditorRegistryDS.CreditorClaimHistoryRow) As Boolean
-        Return Not row.Isaccount_transaction_idNull AndAlso row.account_transaction_id = GetTransactionIdForLinkedClaim
+        Return Not row.Isoutcome_idNull AndAlso row.outcome_id = GetTransactionIdForLinkedClaim
     End Function
 
     Private Function IsLinkedClaim(row As CreditorRegistryDS.CreditorClaimRow) As Boolean

@@ -61,7 +61,7 @@ Partial Public Class AccountTransactionForm
     ''' The claim's history row written for this transaction.
     ''' </summary>
     Private Function MatchesLinkedOutcome(row As CreditorRegistryDS.CreditorClaimHistoryRow) As Boolean
-        Return Not row.Isaccount_transaction_idNull AndAlso row.account_transaction_id = GetTransactionIdForLinkedClaim
+        Return Not row.Isoutcome_idNull AndAlso row.outcome_id = GetTransactionIdForLinkedClaim
     End Function
 
     Private Function MatchesLinkedClaim(row As CreditorRegistryDS.CreditorClaimRow) As Boolean

@@ -24,9 +24,9 @@ Partial Public Class AccountTransactionForm
             currentClaim.transaction_id <> GetTransactionIdForLinkedClaim Then
 
             Dim ht = GetCreditorRegistryDS.CreditorClaimHistory
-            ' Rows with a null account_transaction_id are filtered out first, because reading that
+            ' Rows with a null outcome_id are filtered out first, because reading that
             ' typed column on a null row throws.
-            Dim linkedCurrentTransactionDataRow = ht.Where(Function(x) Not x.Isaccount_transaction_idNull).FirstOrDefault(Function(x) x.account_transaction_id = GetTransactionIdForLinkedClaim)
+            Dim linkedCurrentTransactionDataRow = ht.Where(Function(x) Not x.Isoutcome_idNull).FirstOrDefault(Function(x) x.outcome_id = GetTransactionIdForLinkedClaim)
 
             If Not linkedCurrentTransactionDataRow Is Nothing Then
 
