@@ -171,6 +171,7 @@ Namespace OBVEVO.Interop
 
             Dim retVal As Boolean = Me.Run("денежных средст")
             If retVal Then
+                Me.ExcecptionHandle("При добавлении импортированных денежных средств, произошла ошибка.")
                 Me.engine = New CashMoneyImport1C
                 Me.recipient = New KmImport.MoneyImportBO(Me.ManProcID, date_import)
 
