@@ -126,7 +126,7 @@ Namespace OBVEVO.Interop
             row.account_id = _accountId
             If _deptorAccountId <> Guid.Empty Then row.deptor_account_id = _deptorAccountId
             row.transaction_type = transactionType
-            row.amount = CDec(oper.Sum)
+            row.amount = If(transactionType = DBCommon.AccountingTypeEnum.Outcome, -CDec(oper.Sum), CDec(oper.Sum))
             row.transaction_date = oper.OperDate.Date
             row.payment_date = oper.OperDate
             row.payment_basing = oper.Description

@@ -49,12 +49,18 @@ Public Class AccountTransactionImporter1CTests
             Assert.True(importer.Import(owner, #3/1/2024#, #3/31/2024#, 1, account.account_id, Guid.Empty))
         End Using
 
-        Dim rows = BO.AccountTransactionBO.GetByAccountId(account.account_id).AccountTransaction.OrderBy(Function(r) r.transaction_date).ToList()
+        Dim ds = BO.AccountTransactionBO.GetByAccountId(account.account_id)
+        Dim rows = ds.AccountTransaction.OrderBy(Function(r) r.transaction_date).ToList()
         Assert.Equal(2, rows.Count)
         Assert.Equal((CInt(DBCommon.AccountingTypeEnum.Income), 1000D, #3/5/2024#, "Оплата от покупателя"),
                      (rows(0).transaction_type, rows(0).amount, rows(0).transaction_date, rows(0).payment_basing))
-        Assert.Equal((CInt(DBCommon.AccountingTypeEnum.Outcome), 250.5D, #3/10/2024#), (rows(1).transaction_type, rows(1).amount, rows(1).transaction_date))
+        ' An expense is negative, as every other writer stores it.
+        Assert.Equal((CInt(DBCommon.AccountingTypeEnum.Outcome), -250.5D, #3/10/2024#), (rows(1).transaction_type, rows(1).amount, rows(1).transaction_date))
         Assert.All(rows, Sub(r) Assert.Equal(user.Id, r.author))
+        ' Once confirmed, the imported expense lowers the account's balance.
+        rows(1).outcome_is_confirmed = True
+        BO.AccountTransactionBO.Update(ds)
+        Assert.Equal(749.5D, BO.AccountBO.CalculateRestAmount(account.account_id, #3/31/2024#))
         Assert.Contains("Импорт из 1С успешно закончен.", File.ReadAllText(importer.LogFileName))
     End Sub
 
