@@ -73,8 +73,9 @@ Namespace BO
         ''' </summary>
         Public Shared Function GetNotClosedWithAppointByAccountGroupAndManprocId(ByVal manProcId As Guid) As DeptorAccountDS
             Return Find(OfProcedure & " AND (DA.is_close IS NULL OR DA.is_close = @p1) AND DA.account_type IN (@p2, @p3, @p4)" &
-                " AND EXISTS (SELECT 1 FROM Account AS A WHERE A.manproc_id = @p5 AND A.account_group = DA.account_type)" & Ordered,
-                {manProcId, False, CInt(DBCommon.AccountTypeEnum.Main), CInt(DBCommon.AccountTypeEnum.Pledge), CInt(DBCommon.AccountTypeEnum.Earnest), manProcId})
+                " AND EXISTS (SELECT 1 FROM Account AS A WHERE A.manproc_id = @p5 AND A.account_group = CASE DA.account_type WHEN @p2 THEN @p6 WHEN @p3 THEN @p7 ELSE @p8 END)" & Ordered,
+                {manProcId, False, CInt(DBCommon.AccountTypeEnum.Main), CInt(DBCommon.AccountTypeEnum.Pledge), CInt(DBCommon.AccountTypeEnum.Earnest), manProcId,
+                 CInt(GARTARO.Domain.AccountingGroupsEnum.DebtorsFounds), CInt(GARTARO.Domain.AccountingGroupsEnum.Mortgage), CInt(GARTARO.Domain.AccountingGroupsEnum.Makings)})
         End Function
 
         ''' <summary>

@@ -14,19 +14,20 @@ Partial Module DBCommon
     End Enum
 
     ''' <summary>
-    ''' What a debtor account is appointed for (DeptorAccount.account_type); 1-4 are also the
-    ''' account groups of the procedure (Account.account_group).
+    ''' What a debtor account is appointed for (DeptorAccount.account_type), numbered as 032's
+    ''' debtor-account code reads it. OwnFunds (the AU's own funds) has no purpose of its own: the
+    ''' forms take it for an account without one.
     ''' </summary>
     Public Enum AccountTypeEnum
         All = -1
         Undefined = 0
+        OwnFunds = 0
         Main = 1
-        OwnFunds = 2
+        Earnest = 2
         Pledge = 3
-        Earnest = 4
-        RewardAU = 5
-        ClaimsRepayments = 6
-        ConfiscatedBuilding = 7
+        RewardAU = 4
+        ClaimsRepayments = 5
+        ConfiscatedBuilding = 6
     End Enum
 
     ''' <summary>Kinds of correspondence: one register and one file-storage folder each.</summary>

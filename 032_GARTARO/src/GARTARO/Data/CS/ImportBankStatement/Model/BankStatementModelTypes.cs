@@ -11,7 +11,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.Model
         WithoutAppointment = 0,
         Primary = 1,
         Mortgage = 3,
-        Makings = 4
+        Makings = 2
     }
 
     /// <summary>
