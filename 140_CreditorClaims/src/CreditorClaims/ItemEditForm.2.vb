@@ -163,6 +163,107 @@ Partial Public Class ItemEditForm
         ' loaded.
         cbContinueCreation.Visible = False
     End Sub
+
+    ''' <summary>
+    ''' Переносит значения полей в строку и сохраняет объект (обратное LoadItemData): новый и
+    ''' клонированный объект создаётся, существующий обновляется, затем сохраняются изменения
+    ''' во вложенных файлах (файлы нового объекта переносятся в его папку).
+    ''' </summary>
+    Private Sub SaveItemData() 'DoFillRow
+        Dim row As ItemListDS.ItemListRow = ItemListRow
+        row.group_id = GroupIds(comboGroups.SelectedIndex)
+        DBCommon.SetDbValue(row, "item_number", txtItemNumber.Text, DBCommon.DBTypeEnum.Integer)
+        DBCommon.SetDbValue(row, "name", txtName.Text, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "comment", txtComment.Text, DBCommon.DBTypeEnum.String)
+        If _groupType >= 5 Then
+            DBCommon.SetDbValue(row, "item_sum", txtSum.Text, DBCommon.DBTypeEnum.Currency)
+            DBCommon.SetDbValue(row, "valuta", comboValuta.Text, DBCommon.DBTypeEnum.String)
+            If _groupType = 6 Then
+                row.type6 = comboType6Types.SelectedIndex
+                ' Bank money keeps the debtor account it lies on (MatchesItemBank finds it again).
+                Dim account As ClaimRecord = TryCast(lstAccount.SelectedItem, ClaimRecord)
+                If comboType6Types.SelectedIndex = 1 AndAlso account IsNot Nothing AndAlso account.DebtorAccount IsNot Nothing Then row.bank = account.DebtorAccount.deptor_account_id Else row.SetbankNull()
+                row.json = Newtonsoft.Json.JsonConvert.SerializeObject(BuildAccountItem())
+            End If
+        Else
+            DBCommon.SetDbValue(row, "inventory_number", txtInventoryNumber.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(row, "made_year", txtMadeYear.Text, DBCommon.DBTypeEnum.Integer)
+            DBCommon.SetDbValue(row, "quantity", txtQuantity.Text, DBCommon.DBTypeEnum.Double)
+            DBCommon.SetDbValue(row, "valuta", cbQuantityUnit.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(row, "price_balance", txtPriceBalance.Text, DBCommon.DBTypeEnum.Currency)
+            DBCommon.SetDbValue(row, "price_permanent", txtPricePermanent.Text, DBCommon.DBTypeEnum.Currency)
+            DBCommon.SetDbValue(row, "price_estimation", txtPriceEstimation.Text, DBCommon.DBTypeEnum.Currency)
+            row.item_sold = cbItemSold.Checked
+            DBCommon.SetDbValue(row, "price_sold", ItemSold1.PriceSold, DBCommon.DBTypeEnum.Currency)
+            DBCommon.SetDbValue(row, "date_sold", If(IsDate(ItemSold1.SoldDate), ItemSold1.SoldDate, Nothing), DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(row, "sold_contract_number", ItemSold1.SoldContractNumber, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(row, "method_implementation", ItemSold1.GetSelectedMethodImplementation, DBCommon.DBTypeEnum.String)
+            row.owned_by_mortgagee = cbOwnedByMortgagee.Checked
+            DBCommon.SetDbValue(row, "owned_by_price", ItemOwnedbyMortgagee.PriceOwned, DBCommon.DBTypeEnum.Currency)
+            DBCommon.SetDbValue(row, "owned_by_reason", ItemOwnedbyMortgagee.ReasonOwned, DBCommon.DBTypeEnum.String)
+            row.item_exclude = cbExclude.Checked
+            row.item_deposit = cbItemDeposit.Checked
+            row.is_write_off = cbIsWriteOff.Checked
+            DBCommon.SetDbValue(row, "write_off_reason", txtWriteOffReason.Text, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(row, "write_off_date", If(IsDate(mtbWriteOffDate.Text), mtbWriteOffDate.Text, Nothing), DBCommon.DBTypeEnum.Date)
+            row.is_available = cbIsAvailable.Checked
+            row.at_balance = cbAtBalance.Checked
+            If cbItemDeposit.Checked AndAlso cmbClaim.SelectedItem IsNot Nothing Then row.claim_id = DirectCast(cmbClaim.SelectedItem, DataUtils.CreditorClaimComboItem).ClaimID Else row.Setclaim_idNull()
+            If cmbAssestTag.SelectedItem IsNot Nothing Then row.tag = CShort(DirectCast(cmbAssestTag.SelectedItem, AssetsTagItem).Value)
+            If panelRealEstate.Enabled Then
+                _realEstateInfo.Address = txtAddressObject.Text
+                _realEstateInfo.FoundationGosReg = txtFoundationReg.Text
+                _realEstateInfo.KadastrNumber = txtKadastNumber.Text
+                _realEstateInfo.NumberGosReg = txtNumberReg.Text
+                _realEstateInfo.DateGosReg = If(IsDate(mtbDateReg.Text), mtbDateReg.Text, Nothing)
+                _realEstateInfo.DateTerminationRight = If(IsDate(mtbDateRegTerminationRight.Text), mtbDateRegTerminationRight.Text, Nothing)
+                _realEstateInfo.Appointment = CStr(comboAppointmentObject.SelectedItem)
+                _realEstateInfo.RestrictionRight = CStr(comboRestrictionRight.SelectedItem)
+                _realEstateInfo.SquareObject = If(String.IsNullOrEmpty(txtSquareObject.Text), 0, CDbl(txtSquareObject.Text))
+                _realEstateInfo.VidRight = CStr(comboVidRight.SelectedItem)
+                row.json = Newtonsoft.Json.JsonConvert.SerializeObject(_realEstateInfo)
+            End If
+
+            ' The exposure tab: category, stage, classification and recipients as LoadItemData(row) reads them.
+            Dim exposure As New gartaro.datamart.Данные_вкладки_экспозиция_объекта_КМ
+            biddingPreparationPage.DataSave(exposure)
+            Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer()
+            row.category_id = BiddingItemCategoriesExtensions.GetByName(exposure.Категория)
+            row.bidding_stage_id = BiddingItemStagesExtensions.GetByName(exposure.Стадия)
+            row.fedresurs_class_json = serializer.Serialize(exposure.КлассификацияЕФРСБ)
+            row.recepient_all = exposure.Круг_лиц_с_доступом.ToAll
+            row.recepient_pro = exposure.Круг_лиц_с_доступом.ToSelectedPro
+            row.recepient_pro_json = serializer.Serialize(exposure.Круг_лиц_с_доступом.SelectedPro)
+            Dim regionCode As Short = GetRegionCode(CStr(cmbRegion.SelectedItem))
+            If regionCode >= 0 Then row.region_code = regionCode.ToString() Else row.Setregion_codeNull()
+        End If
+        row.has_pinned_file = lstAttachedFiles.Items.Count > 0
+
+        If IsNewItem OrElse IsCloneMode Then
+            BO.ItemListBO.Create(ItemListData)
+        Else
+            BO.ItemListBO.Update(ItemListData)
+        End If
+        ResetPreviewHost()
+        If CollateralId = Guid.Empty Then _attachedFiles.CopyFilesToNewItem(row.item_id)
+    End Sub
+
+    Private Sub OnOkClick(sender As Object, e As EventArgs) Handles btnOk.Click
+        Try
+            SaveItemData()
+            ' "Продолжить создание": the form stays open for the next new item; the caller still
+            ' gets OK when it closes (OnFormClosing).
+            If IsNewItem AndAlso cbContinueCreation.Checked Then
+                IsRetained = True
+                DialogResult = DialogResult.None
+                PrepareNewItem()
+            End If
+        Catch ex As Exception
+            Common.Alert.ShowErrorBox(ex)
+            ' btnOk carries DialogResult OK; None keeps the form open after a failed save.
+            DialogResult = DialogResult.None
+        End Try
+    End Sub
     ''' <summary>
     ''' Валидация данных о лоте
     ''' </summary>

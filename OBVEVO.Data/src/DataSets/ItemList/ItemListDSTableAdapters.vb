@@ -19,7 +19,10 @@ Namespace ItemListDSTableAdapters
             Return FillWhere(table, If(String.IsNullOrEmpty(condition), "", condition & " ") & "ORDER BY ItemGroup.name, ItemList.item_number", values)
         End Function
 
-        ''' <summary>The group's name and kind go into g_name and g_iscustom.</summary>
+        ''' <summary>
+        ''' The group's name and kind go into g_name and g_iscustom; the columns the typed table lacks
+        ''' leave it again, so an item's values copy into a new item row (the item form's clone).
+        ''' </summary>
         Protected Overrides Sub OnFilled(ByVal table As DataTable)
             SetGroupNames(table)
         End Sub
@@ -30,6 +33,9 @@ Namespace ItemListDSTableAdapters
                 row("g_iscustom") = row("group_iscustom")
             Next
             table.AcceptChanges()
+            For Each column As String In {"group_name", "group_iscustom", "inventory_report"}
+                If table.Columns.Contains(column) Then table.Columns.Remove(column)
+            Next
         End Sub
 
         Public Function MaxNumber(ByVal manProcId As Guid) As Object
