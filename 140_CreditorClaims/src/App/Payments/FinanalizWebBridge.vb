@@ -67,8 +67,36 @@ Public Class FinanalizWebBridge
     Return String.Empty
   End Function
 
+  ''' <summary>
+  ''' The page saves an analysis in the form GetFaByID gives it (FinanalysisJsonBuilder): its
+  ''' parameters go to the analysis of the list (FinanalizBO), its balances to the balance rows of
+  ''' their dates (FinanalizDataBO), line "1110" to column b1110.
+  ''' </summary>
   Public Overrides Sub SaveToAMA(Sum As String) Implements IExternalWebFinanaliz.SaveJsonToDataBaseExternal
-
+    Try
+      Dim analysis = Newtonsoft.Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.FA.App.АнализМодель)(Sum)
+      Dim ds As OBVEVO.Data.FinanalizDS = OBVEVO.Data.BO.FA.FinanalizBO.GetById(New Guid(analysis.id))
+      Dim row As OBVEVO.Data.FinanalizDS.FinanalizRow = ds.Finanaliz(0)
+      If analysis.Параметры IsNot Nothing Then
+        row.name = analysis.Параметры.Наименование
+        row.unit = analysis.Параметры.Единица_измерения
+        row.refinancing_rate = analysis.Параметры.Ставка_рефинансирования
+        row.active = analysis.Параметры.Учитывать_в_документах
+        OBVEVO.Data.BO.FA.FinanalizBO.Update(ds)
+      End If
+      Dim data As OBVEVO.Data.FInanalizDataNbDS = OBVEVO.Data.BO.FA.FinanalizDataBO.GetList(row.finanaliz_id)
+      For Each primary In If(analysis.Первичные_балансы, New List(Of OBVEVO.Domain.FA.App.ПервичныеБалансыМодель))
+        For Each line As OBVEVO.Data.FInanalizDataNbDS.FinanalizDataNbRow In data.FinanalizDataNb
+          If line.date_pick.ToString("dd.MM.yyyy") <> primary.Дата Then Continue For
+          For Each cell In primary.Строки
+            If data.FinanalizDataNb.Columns.Contains("b" & cell.Key) Then line("b" & cell.Key) = cell.Value
+          Next
+        Next
+      Next
+      OBVEVO.Data.BO.FA.FinanalizDataBO.Update(data)
+    Catch ex As Exception
+      _log.ErrorFormat("Ошибка при сохранении Финанализа {0}", ex.Message)
+    End Try
   End Sub
 
 #End Region
