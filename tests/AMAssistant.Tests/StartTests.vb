@@ -107,6 +107,8 @@ Public Class StartTests
         ' The start also set up the document library in the program's folders: the grid export's document, as meta-inf.xml
         ' lists it there, with its element.
         Assert.Equal(1, OBVEVO.Reports.CS.ReportLib.DocumentFactory.TheInstance.Produce(OBVEVO.Reports.Documents.GridReport, Nothing).GetElements().Count)
+        ' and registered the lookups' filters (the creditors' list the document forms' callbacks open).
+        Assert.NotNull(OBVEVO.UIBase.Lookup.LFilters.Creditors)
     End Sub
 
     ''' <summary>The names of the methods a method calls, in the order of its code (members of WPF types do not resolve here).</summary>

@@ -43,6 +43,8 @@ Namespace ManagerProcedureForms
             End With
             OBVEVO.Reports.CS.ReportLib.DocumentFactory.TheInstance.LoadDocumentMetainfo()
             OBVEVO.Reports.Documents.TheInstance.Init()
+            ' The lookups' filters, before any lookup is opened.
+            LookupFilterRegistry.RegisterFilters()
         End Sub
 
     End Module
