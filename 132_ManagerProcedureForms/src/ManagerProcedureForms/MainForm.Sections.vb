@@ -125,7 +125,7 @@ Partial Public Class MainController
         ' as the action section to reopen.
         m_Inst = New ActionController(View)
         AMAState.ActionNameSectionKey = "ActionNameSection"
-        AMAState.ContentView = New DocumentsGridView()
+        AMAState.ContentView = New CreditorClaims.DocumentsGridView()
         LoadContentView()
     End Sub
 
