@@ -390,7 +390,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailInSection"
         m_Inst = New MailInController(View)
         AMAState.MailOutSectionKey = "MailInSection"
-        AMAState.ContentView = New MailInGridView()
+        AMAState.ContentView = New MailInView()
         LoadContentView()
     End Sub
 
