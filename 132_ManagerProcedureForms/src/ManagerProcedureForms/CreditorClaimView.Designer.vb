@@ -1,6 +1,6 @@
 Namespace ManagerProcedureForms
 Partial Class CreditorClaimView
-	Inherits GridSectionControl
+	Inherits CreditorClaims.RegistryGridView
 
 	'NOTE: The following procedure is required by the Windows Form Designer
 	'It can be modified using the Windows Form Designer.  

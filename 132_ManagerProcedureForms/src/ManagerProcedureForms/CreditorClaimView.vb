@@ -10,13 +10,13 @@ Imports OBVEVO.Common.ViewUtils
 
 Namespace ManagerProcedureForms
 Public Class CreditorClaimView
-	Inherits GridSectionControl
+	Inherits CreditorClaims.RegistryGridView
 
 #Region "Fields"
 
     Public Const GridNameText As String = "RegistryClaimCur grid"
     ''' <summary>
-    ''' Field names must match CreditorClaim columns. BuildView and the totals look up "_name",
+    ''' Field names must match CreditorClaim columns. LoadInterface and the totals look up "_name",
     ''' "claim_sum" and the confirmed paid/rest columns by these names.
     ''' </summary>
     Private Shared _columnsInfo As ColumnInfo() = New ColumnInfo() _
@@ -198,9 +198,9 @@ Public Class CreditorClaimView
         CType(Me.Controller, CreditorClaimController).ClaimGrid = Me.GetRegistryClaimCurViewState
     End Sub
 
-    Public Overrides Sub BuildView(pFirstRequest As Boolean)
+    Public Overrides Sub LoadInterface(pFirstRequest As Boolean)
 
-        MyBase.BuildView(pFirstRequest)
+        MyBase.LoadInterface(pFirstRequest)
         Me.SuspendLayout()
 
         ' The "_name" and "claim_sum" columns are used without a Nothing check, so they must exist
@@ -226,7 +226,7 @@ Public Class CreditorClaimView
             col.CellViewer = New AlignedTextRow
         End If
 
-        ' This must stay after MyBase.BuildView, because the summary reads the grid's group
+        ' This must stay after MyBase.LoadInterface, because the summary reads the grid's group
         ' titles.
         UpdateTotals()
 
@@ -285,10 +285,10 @@ Public Class CreditorClaimView
     Private Sub GroupCollapsed(ByVal sender As Object, ByVal e As EventArgs)
         For Each gr As Xceed.Grid.GroupBase In Me.ContentViewGrid.Grid.Groups
             Dim oG As CustomGroupManagerRow = DirectCast(gr.HeaderRows(0), CustomGroupManagerRow)
-            If Me.GroupStates.ContainsKey(oG.Title) Then
-                Me.GroupStates(oG.Title) = gr.Collapsed
+            If Me.ExpansionStates.ContainsKey(oG.Title) Then
+                Me.ExpansionStates(oG.Title) = gr.Collapsed
             Else
-                Me.GroupStates.Add(oG.Title, gr.Collapsed)
+                Me.ExpansionStates.Add(oG.Title, gr.Collapsed)
             End If
         Next
     End Sub
