@@ -78,8 +78,6 @@ Partial Public Class MainController
                     ' Only grid views raise selection changes. Each new grid view gets its own
                     ' handler, so the action menu follows the rows selected in it.
                     AddHandler .GridContentView.ChangedSelectedRows, AddressOf OnSelectedRowsChanged
-                ElseIf TypeOf .ContentView Is GridSectionControl Then
-                    AddHandler CType(.ContentView, GridSectionControl).ChangedSelectedRows, AddressOf OnSelectedRowsChanged
                 End If
 
                 ' The menus are refreshed after the control is shown, using the controller of the
