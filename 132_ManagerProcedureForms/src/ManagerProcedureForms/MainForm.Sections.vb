@@ -78,8 +78,6 @@ Partial Public Class MainController
                     ' Only grid views raise selection changes. Each new grid view gets its own
                     ' handler, so the action menu follows the rows selected in it.
                     AddHandler .GridContentView.ChangedSelectedRows, AddressOf OnSelectedRowsChanged
-                ElseIf TypeOf .ContentView Is GridSectionControl Then
-                    AddHandler CType(.ContentView, GridSectionControl).ChangedSelectedRows, AddressOf OnSelectedRowsChanged
                 End If
 
                 ' The menus are refreshed after the control is shown, using the controller of the
@@ -125,7 +123,7 @@ Partial Public Class MainController
         ' as the action section to reopen.
         m_Inst = New ActionController(View)
         AMAState.ActionNameSectionKey = "ActionNameSection"
-        AMAState.ContentView = New DocumentsGridView()
+        AMAState.ContentView = New CreditorClaims.DocumentsGridView()
         LoadContentView()
     End Sub
 
@@ -390,7 +388,7 @@ Partial Public Class MainController
         AMAState.CurrentSection = "MailInSection"
         m_Inst = New MailInController(View)
         AMAState.MailOutSectionKey = "MailInSection"
-        AMAState.ContentView = New MailInGridView()
+        AMAState.ContentView = New MailInView()
         LoadContentView()
     End Sub
 
