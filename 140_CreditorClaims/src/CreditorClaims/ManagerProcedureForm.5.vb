@@ -151,28 +151,24 @@ Partial Public Class ManagerProcedureForm
                 End If
             End If
 
-            ' The transaction is committed once the row is written, and rolled back on an error.
+            ' Only the create branch commits this transaction here.
             Dim transaction As IDbTransaction = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
+
+            row = FillManagerProcedureRow(row)
 
             ' Keeps the source procedure id, because Create replaces _manProcId; the conversion
             ' steps below copy from this id to the new one.
             Dim oldProcedureId As Guid = _manProcId
-            Try
-                row = FillManagerProcedureRow(row)
-                If _procedureState = 1 OrElse _procedureState = 3 Then
-                    ' создание процедуры
-                    _manProcId = ManagerProcedureBO.Create(_managerProcedureData, WorkspaceState.CurrentUser, transaction)
-                    DataExchangeBO.CreateNew(_manProcId, transaction)
-                Else
-                    ' редактирование процедуры
-                    ManagerProcedureBO.Update(_managerProcedureData, transaction)
-                End If
+            If _procedureState = 1 OrElse _procedureState = 3 Then
+                ' создание процедуры
+                _manProcId = ManagerProcedureBO.Create(_managerProcedureData, WorkspaceState.CurrentUser, transaction)
+
+                DataExchangeBO.CreateNew(_manProcId, transaction)
+
                 transaction.Commit()
-            Catch
-                transaction.Rollback()
-                Throw
-            End Try
-            If _procedureState = 2 Then
+            Else
+                ' редактирование процедуры
+                ManagerProcedureBO.Update(_managerProcedureData, transaction)
                 AppointmentBO.UpdateAppointmentsByManagerProcedure(row)
             End If
 
