@@ -1,9 +1,3 @@
-' ContactDS: typed DataSet code written by Mono's xsd tool from ContactDS.xsd
-' (xsd ContactDS.xsd /dataset /language:VB), then post-processed by hand so that callers in other
-' assemblies can use it as they use the typed DataSets of Visual Studio: classes are Partial,
-' the column properties and table constructors are Public, each table is a
-' TypedTableBase(Of Row) (LINQ over rows) and column names that are Visual Basic keywords keep
-' their own name ([date], not _date).
 Option Strict Off
 Option Explicit On
 '

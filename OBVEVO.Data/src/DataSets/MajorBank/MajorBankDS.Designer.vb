@@ -1,8 +1,3 @@
-' MajorBankDS: typed DataSet code written by Mono's xsd tool from MajorBankDS.xsd
-' (xsd MajorBankDS.xsd /dataset /language:VB), then post-processed by hand so that callers in other
-' assemblies can use it as they use the typed DataSets of Visual Studio: classes are Partial,
-' the column properties and table constructors are Public and each table is a
-' TypedTableBase(Of Row) (LINQ over rows).
 Option Strict Off
 Option Explicit On
 
