@@ -144,6 +144,11 @@ namespace GARTARO.Data.CS
                 npgsqlParameter.Precision = 4;
                 npgsqlParameter.Scale = 19;
             }
+            else if (IsNpgsqlConnection(command) && valueType == DbType.DateTime && param.Value is string)
+            {
+                // A date given as text goes untyped, as AddParameter sends text.
+                ((NpgsqlParameter)param).NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Unknown;
+            }
             else
             {
                 param.DbType = valueType;
@@ -179,6 +184,10 @@ namespace GARTARO.Data.CS
             IDbDataParameter param = command.CreateParameter();
             param.ParameterName = name;
             param.Value = value;
+            // Npgsql types a string as text, which PostgreSQL does not convert to a date or number
+            // column; sent untyped, the server reads it as the column's type.
+            if (value is string && param is NpgsqlParameter npgsqlParameter)
+                npgsqlParameter.NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Unknown;
             command.Parameters.Add(param);
         }
 
