@@ -1,11 +1,14 @@
 using System;
+using GARTARO.Data.CS.ProcedureRegister;
 using GARTARO.Data.CS.ProcedureRegister.BO;
 using Npgsql;
+using OBVEVO.Domain.Debtor;
+using OBVEVO.Domain.Procedures;
 using Xunit;
 
 /// <summary>
 /// A procedure registration starts by writing a draft debtor and a draft procedure, and a cancelled
-/// registration deletes them again.
+/// registration deletes them again; a registration with a debtor not yet in the database writes it.
 /// </summary>
 public class ProcedureRegisterTests : IClassFixture<SchemaDatabase>
 {
@@ -72,6 +75,44 @@ public class ProcedureRegisterTests : IClassFixture<SchemaDatabase>
         {
             var error = Assert.Throws<Exception>(() => new ProcedureCreateBO(conn, Guid.NewGuid()));
             Assert.Equal("Произошла ошибка при получении первой записи в таблице контрагентов", error.Message);
+        }
+    }
+
+    [Fact]
+    public void A_new_debtor_is_registered_with_its_director()
+    {
+        Guid manager = Guid.NewGuid(), user = Guid.NewGuid();
+        var bankruptcy = new Guid("00000005-0000-0000-0000-000000000000");
+        _db.Insert("Manager", ("manager_id", manager), ("lastname", "Иванов"), ("firstname", "Пётр"), ("middlename", "Сергеевич"), ("inn", "770000000001"),
+            ("sex", true), ("phone", ""), ("celphone", ""), ("fax", ""), ("a_index", ""), ("a_region", ""), ("a_city", ""), ("a_address", ""),
+            ("passport_series", ""), ("passport_number", ""), ("passport_given", ""));
+        _db.Insert("UserList", ("user_id", user), ("manager_id", manager), ("login", "ivanov"));
+        var info = new CourtProcedureInfo
+        {
+            ManagerId = manager, ProcedureType = bankruptcy, CourtID = Guid.NewGuid(), OrderNumber = "А40-1/2024",
+            OrderDate = new DateTime(2024, 1, 15).ToShortDateString(), FinishDate = new DateTime(2024, 4, 15).ToShortDateString(), Cost = "30000",
+            Debtor = new CourtDebtorInfo
+            {
+                FullName = "Общество с ограниченной ответственностью «Лютик»", ShortName = "ООО Лютик", Inn = "7700000099",
+                Address = new OBVEVO.Domain.Address.Address { RegionCode = "77", City = "Москва" },
+                LeaderType = DebtorLeaderType.Physical, LeaderLastName = "Сидоров", LeaderFirstName = "Пётр", LeaderMiddleName = "Ильич"
+            }
+        };
+
+        using (var conn = _db.Open())
+        {
+            new ProcedureRegisterBO(conn, info.ManagerId).RegisterNewProcedure(info, user, false);
+
+            using (var cmd = new NpgsqlCommand("SELECT d.manager_lastname, d.manager_firstname, d.manager_middlename, d.manager_type " +
+                "FROM Deptor d JOIN ManagerProcedure mp ON mp.deptor_id = d.deptor_id WHERE mp.manproc_id = @id", conn))
+            {
+                cmd.Parameters.AddWithValue("id", info.ManProcId);
+                using (var r = cmd.ExecuteReader())
+                {
+                    Assert.True(r.Read());
+                    Assert.Equal(new object[] { "Сидоров", "Пётр", "Ильич", 1 }, new[] { r[0], r[1], r[2], r[3] });
+                }
+            }
         }
     }
 }

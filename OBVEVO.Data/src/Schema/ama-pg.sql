@@ -1873,6 +1873,10 @@ CREATE TABLE FilterStorage (
 );
 -- 032 GARTARO.Data.CS: the draft debtor of a procedure registration (RegisterTempDAO.CreateTempDebtor)
 ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_type integer;
+-- and its director (CourtRecordWriter.InsertDebtor; DeptorDS, the debtor form)
+ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_lastname text;
+ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_firstname text;
+ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_middlename text;
 -- The date the program closed a procedure (032's deleted-procedures list beside gartaro_procedure_switch_date)
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS gartaro_procedure_close_date timestamp;
 -- 059
