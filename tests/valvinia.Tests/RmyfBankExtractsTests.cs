@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.Linq;
 using valvinia.db;
@@ -32,10 +33,10 @@ namespace valvinia.Tests
                        (3, 1, 1, '40817810000000000003', '2024-03-01', '2024-03-31', '2024-04-01 10:00');");
         }
 
-        object Act(string action, Dictionary<string, string> url_args)
+        object Act(string action, Dictionary<string, string> url_args, object post_data = null)
         {
             var backend = new valvinia.rmyf.Backend { connection = Connection.Create(m_db.ConnectionString), связь_с_LORDATEC = m_host };
-            return valvinia.rmyf.ForScripting.Actions(backend)("index.html", action, url_args, null);
+            return valvinia.rmyf.ForScripting.Actions(backend)("index.html", action, url_args, post_data);
         }
 
         [Fact]
@@ -68,6 +69,41 @@ namespace valvinia.Tests
         public void Unknown_action_is_a_bad_request()
         {
             Assert.Throws<valvinia.wbi.ajax.BadRequestException>(() => Act("bextract.no-such-action", new Dictionary<string, string>()));
+        }
+
+        [Fact]
+        public void An_ordered_statement_is_processed_and_its_document_stored_with_the_programs_ids()
+        {
+            // The program runs in ru-RU (Sub Main); the module sends dates as text in that culture, and
+            // its connection reads them day first.
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("ru-RU");
+            try
+            {
+                PgDatabase.Execute(m_db.ConnectionString, "delete from rmyf_bextract; delete from rmyf_debtor; delete from rmyf_manager;");
+                Guid debtor = Guid.NewGuid(), manager = Guid.NewGuid();
+                m_host.Statements = new List<valvinia.mod.rmyf.Параметры_выписки> { new valvinia.mod.rmyf.Параметры_выписки {
+                    Номер_расчётного_счёта = "40817810000000000009",
+                    Должник = new valvinia.mod.Должник { ama_id = debtor.ToString("B"), ИНН = "500100732261", фамилия = "Орлов" },
+                    АУ = new valvinia.mod.АУ { ama_id = manager.ToString("B"), ИНН = "770000000002", фамилия = "Петров" } } };
+                // Mono's JavaScriptSerializer leaves the request's Cyrillic-named fields empty, so the order
+                // reaches the backend as the typed request.
+                new valvinia.rmyf.Backend { connection = Connection.Create(m_db.ConnectionString), связь_с_LORDATEC = m_host }.bextract_store_request(new valvinia.rmyf.bextract.store.Req {
+                    В_процедуре = "текущей", По_счетам = "всем_основным", За_период = "выбранный",
+                    выбранный_период = new valvinia.rmyf.bextract.store.Req.Период { с_даты = "2024-01-01", по_дату = "2024-01-31" } });
+                dynamic all = Act("bextract.jqgrid", new Dictionary<string, string> { { "rows", "10" } });
+                var id = new Dictionary<string, string> { { "id_BExtract", ((IEnumerable<dynamic>)all.rows).Single().id_BExtract.ToString() } };
+
+                dynamic processed = Act("bextract.process-selected", id);
+                Assert.True((bool)processed.Отметить_как_учтённую);
+                Assert.Equal(debtor.ToString("B"), m_host.ProcessedAccount.должник.id);
+
+                Act("document.store-open", id, "<html/>");
+                Assert.Equal(manager, new Guid(m_host.DocumentProcedure.АУ.ama_id));
+                Assert.Equal(debtor, new Guid(m_host.DocumentProcedure.должник.ama_id));
+                Assert.Equal("Орлов", m_host.DocumentProcedure.должник.фамилия);
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
         }
     }
 }

@@ -241,7 +241,7 @@ namespace valvinia.rmyf {
             }
             foreach(var d in порция) {
                 dynamic row=new {
-                    ama_id=d.ama_id,
+                    id_ama_Debtor=d.ama_id,
                     LastName=d.фамилия,
                     FirstName=d.имя,
                     MiddleName=d.отчество,
@@ -293,7 +293,7 @@ namespace valvinia.rmyf {
             }
             foreach(var ау in порция) {
                 dynamic row=new {
-                    ama_id=ау.ama_id,
+                    id_ama_Manager=ау.ama_id,
                     LastName=ау.фамилия,
                     FirstName=ау.имя,
                     MiddleName=ау.отчество,

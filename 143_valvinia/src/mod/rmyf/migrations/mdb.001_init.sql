@@ -4,7 +4,7 @@ create table rmyf_migration (
 );
 create table rmyf_manager (
   id_Manager counter primary key,
-  ama_id varchar(64),
+  id_ama_Manager guid,
   LastName varchar(255),
   FirstName varchar(255),
   MiddleName varchar(255),
@@ -12,7 +12,7 @@ create table rmyf_manager (
 );
 create table rmyf_debtor (
   id_Debtor counter primary key,
-  ama_id varchar(64),
+  id_ama_Debtor guid,
   LastName varchar(255),
   FirstName varchar(255),
   MiddleName varchar(255),

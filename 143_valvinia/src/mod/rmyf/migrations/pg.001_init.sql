@@ -4,7 +4,7 @@ create table rmyf_migration (
 );
 create table rmyf_manager (
   id_Manager serial primary key,
-  ama_id varchar(64),
+  id_ama_Manager uuid,
   LastName varchar(255),
   FirstName varchar(255),
   MiddleName varchar(255),
@@ -12,7 +12,7 @@ create table rmyf_manager (
 );
 create table rmyf_debtor (
   id_Debtor serial primary key,
-  ama_id varchar(64),
+  id_ama_Debtor uuid,
   LastName varchar(255),
   FirstName varchar(255),
   MiddleName varchar(255),
