@@ -204,6 +204,8 @@ Partial Public Class UCManagerReportMenu
     ''' ignored.
     ''' </summary>
     Private Sub OnRegisterMenuMouseDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+        ' Handled, so the item's MouseUp (UCActionBase) does not also send its report number to DoCommand.
+        e.Handled = True
 
         Dim menuItemControl As UCMenuItem = TryCast(sender, UCMenuItem)
 

@@ -114,9 +114,12 @@ Public Class registryMailIn
 
                     Select Case currentItem.Command
                         Case REGISTRY_MAIL
+                            ' Handled, so the item's MouseUp (UCActionBase) does not also send this command to DoCommand, which has no case for it.
+                            e.Handled = True
                             RegisterInfoController.OpenForm(New MailInBridge(), contactId, ControllerState.MainForm)
                             controller.DoSendStatisticToDatamart(DMStatisticSections.OpenFormRegisterMail, Nothing)
                         Case REGISTRY_KOMMERSANT
+                            e.Handled = True
                             ' With g_IsProPlus the person id is empty. Otherwise it is the current
                             ' manager id.
                             Dim personId As Guid = If(g_IsProPlus, Guid.Empty, WorkspaceState.CurrentManagerId)
