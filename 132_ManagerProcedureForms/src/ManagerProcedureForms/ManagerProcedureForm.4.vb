@@ -135,8 +135,9 @@ Namespace ManagerProcedureForms
                         ManagerProcedureBO.Update(_procedureDataSet, transaction)
                     End If
                     transaction.Commit()
-                Catch
+                Catch ex As Exception
                     transaction.Rollback()
+                    _manProcId = oldProcedureId
                     Throw
                 End Try
                 If _formMode = 2 Then
