@@ -1,5 +1,6 @@
 Imports System.Windows.Forms
 Imports Microsoft.Win32
+Imports Npgsql
 Imports OBVEVO.Data
 Imports OBVEVO.Interop
 
@@ -44,17 +45,22 @@ Public Class EstateImport1CTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub TheBankBalancesAndTheCashAreBothSaved()
+    ''' <summary>A debtor's procedure, the debtor's bank (BIK and correspondent account as the import matches them) and its account there.</summary>
+    Private Shared Function NewProcedureWithBank() As Guid
         Dim manProcId = Guid.NewGuid(), deptorId = Guid.NewGuid(), bankId = Guid.NewGuid()
         Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", deptorId)
         Execute("INSERT INTO ManagerProcedure (manproc_id, deptor_id, procedure_start) VALUES (@p0, @p1, @p2)", manProcId, deptorId, #1/1/2024#)
-        ' The debtor's bank (BIK and correspondent account as the import matches them) and its account there.
         Execute("INSERT INTO Contact (contact_id, type_id, lastname, firstname, middlename) VALUES (@p0, @p1, 'ПАО Банк', '044525225', '30101810400000000225')",
                 bankId, DBCommon.GetGuid(DBCommon.ContactType.Bank))
         Execute("INSERT INTO DeptorContacts (deptor_id, contact_id) VALUES (@p0, @p1)", deptorId, bankId)
         Execute("INSERT INTO DeptorAccount (deptor_account_id, deptor_id, account_contact_id, account, is_close) VALUES (@p0, @p1, @p2, '40702810000000000001', false)",
                 Guid.NewGuid(), deptorId, bankId)
+        Return manProcId
+    End Function
+
+    <Fact>
+    Public Sub TheBankBalancesAndTheCashAreBothSaved()
+        Dim manProcId = NewProcedureWithBank()
 
         Using owner As New Form()
             ' The choice dialog: money, on the date the totals are calculated to.
@@ -76,6 +82,23 @@ Public Class EstateImport1CTests
 
         Dim items = BO.ItemListBO.GetByGroup(manProcId, DBCommon.GetGuid(DBCommon.SystemItemGroups.CashAssets)).ItemList.OrderBy(Function(i) i.type6).ToList()
         Assert.Equal({(0, 300.0), (1, 1000.0)}, items.Select(Function(i) (i.type6, i.item_sum)))
+    End Sub
+
+    ''' <summary>
+    ''' The money pass looks for the debtor's banks last when it is made: the statement its connection ran last
+    ''' (pg_stat_activity, read over a second connection) holds the bank type as a parameter, not its id.
+    ''' </summary>
+    <Fact>
+    Public Sub TheMoneyPassFindsTheDebtorsBanksWithTheBankTypeAsAParameter()
+        Dim recipient As New KmImport.MoneyImportBO(NewProcedureWithBank(), #3/31/2024#)
+        Dim program = DirectCast(DB.g_Connection, NpgsqlConnection)
+        Using watcher = DirectCast(DirectCast(program, ICloneable).Clone(), NpgsqlConnection), command As New NpgsqlCommand("SELECT query FROM pg_stat_activity WHERE pid = @pid", watcher)
+            watcher.Open()
+            command.Parameters.AddWithValue("pid", program.ProcessID)
+            Dim statement = CStr(command.ExecuteScalar())
+            Assert.Contains("DeptorContacts", statement)
+            Assert.DoesNotContain(DBCommon.GetGuid(DBCommon.ContactType.Bank).ToString(), statement)
+        End Using
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -179,8 +179,7 @@ Namespace OBVEVO.Interop.KmImport
             ' and contacts are loaded once here.
             Dim _deptorId As Guid = ManagerProcedureBO.GetByManProcId(ManProcID).ManagerProcedure(0).deptor_id
             _DeptorAccount = DeptorAccountBO.GetByDeptorId(_deptorId)
-            ' The debtor's banks: type 6 as Contact.type_id stores it (its id).
-            _ContactDS = ContactBO.GetByDeptorId(_deptorId, " C.type_id = '" & DBCommon.GetGuid(DBCommon.ContactType.Bank).ToString() & "' ")
+            _ContactDS = ContactBO.GetByDeptorId(_deptorId, " C.type_id = @p1 ", DBCommon.GetGuid(DBCommon.ContactType.Bank))
         End Sub
 
         Private _UseDate As Date

@@ -173,10 +173,10 @@ Namespace BO
             Return Find("C.type_id = @p0 AND C.inn = @p1", SroTypeId, inn).Contact
         End Function
 
-        ''' <summary>The contacts bound to the debtor (DeptorContacts) that the caller's condition finds.</summary>
-        Public Shared Function GetByDeptorId(ByVal deptorId As Guid, Optional ByVal condition As String = "") As ContactDS
+        ''' <summary>The contacts bound to the debtor (DeptorContacts) that the caller's condition (with its values as @p1, @p2 …) finds.</summary>
+        Public Shared Function GetByDeptorId(ByVal deptorId As Guid, ByVal condition As String, ByVal ParamArray values As Object()) As ContactDS
             Return Find("C.contact_id IN (SELECT DC.contact_id FROM DeptorContacts AS DC WHERE DC.deptor_id = @p0)" &
-                If(String.IsNullOrWhiteSpace(condition), "", " AND (" & condition & ")") & " ORDER BY C.lastname", deptorId)
+                If(String.IsNullOrWhiteSpace(condition), "", " AND (" & condition & ")") & " ORDER BY C.lastname", {CObj(deptorId)}.Concat(values).ToArray())
         End Function
 
         ''' <summary>The banks of the debtor's accounts.</summary>
