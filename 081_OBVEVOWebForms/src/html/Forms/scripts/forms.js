@@ -12,6 +12,12 @@ function el(id) {
     return typeof id === 'string' ? document.getElementById(id) : id;
 }
 
+// JSON text for a bridge that reads it with JavaScriptSerializer: its dates ("/Date(ms)/" once parsed) go back
+// as the "\/Date(ms)\/" it reads as a date.
+function jss(value) {
+    return JSON.stringify(value).replace(/"\/Date\((-?\d+)\)\/"/g, '"\\/Date($1)\\/"');
+}
+
 // Fills the blanks of model from defaults (a new record gets the fields the bridge reads back).
 function merge(model, defaults) {
     model = model || {};
@@ -34,6 +40,7 @@ function fields(box, model) {
 }
 
 function field(box, obj, key) {
+    if (chosen(obj, key)) { return; }
     var value = obj[key];
     if (value !== null && typeof value === 'object') {
         var group = document.createElement('fieldset');
@@ -61,6 +68,36 @@ function field(box, obj, key) {
     label.appendChild(document.createTextNode(key + ' '));
     label.appendChild(input);
     box.appendChild(label);
+}
+
+// A choice among the items the bridge hands over: a select showing each item's name (a key of the item or a
+// function of it); picking one puts the item's id key into obj[key], or the item itself where id is not given.
+// fields() leaves obj[key] to the select.
+var choices = [];
+function chosen(obj, key) {
+    for (var i = 0; i < choices.length; i++) { if (choices[i][0] === obj && choices[i][1] === key) { return true; } }
+    return false;
+}
+function choice(box, text, list, obj, key, name, id) {
+    list = list || [];
+    if (!chosen(obj, key)) { choices.push([obj, key]); }
+    var select = document.createElement('select');
+    select.options[0] = new Option('', '');
+    var current = obj[key] && id ? obj[key] : JSON.stringify(obj[key]);
+    for (var i = 0; i < list.length; i++) {
+        select.options[i + 1] = new Option(typeof name === 'function' ? name(list[i]) : list[i][name], String(i));
+        if (String(current) === (id ? String(list[i][id]) : JSON.stringify(list[i]))) { select.selectedIndex = i + 1; }
+    }
+    select.onchange = function () {
+        var item = select.value === '' ? null : list[Number(select.value)];
+        obj[key] = item && id ? item[id] : item;
+    };
+    var label = document.createElement('label');
+    label.style.display = 'block';
+    label.appendChild(document.createTextNode(text + ' '));
+    label.appendChild(select);
+    el(box).appendChild(label);
+    return select;
 }
 
 // A list as a table with a column per plain field of its rows; clicking a row hands it to onRow.
