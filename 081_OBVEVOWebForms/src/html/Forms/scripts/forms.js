@@ -71,14 +71,14 @@ function field(box, obj, key) {
 }
 
 // A choice among the items the bridge hands over: a select showing each item's name (a key of the item or a
-// function of it); picking one puts the item's id key into obj[key], or the item itself where id is not given.
-// fields() leaves obj[key] to the select.
+// function of it); picking one puts the item's id key into obj[key], or the item itself where id is not given,
+// and hands the item to after. fields() leaves obj[key] to the select.
 var choices = [];
 function chosen(obj, key) {
     for (var i = 0; i < choices.length; i++) { if (choices[i][0] === obj && choices[i][1] === key) { return true; } }
     return false;
 }
-function choice(box, text, list, obj, key, name, id) {
+function choice(box, text, list, obj, key, name, id, after) {
     list = list || [];
     if (!chosen(obj, key)) { choices.push([obj, key]); }
     var select = document.createElement('select');
@@ -91,6 +91,7 @@ function choice(box, text, list, obj, key, name, id) {
     select.onchange = function () {
         var item = select.value === '' ? null : list[Number(select.value)];
         obj[key] = item && id ? item[id] : item;
+        if (after) { after(item); }
     };
     var label = document.createElement('label');
     label.style.display = 'block';
