@@ -18,6 +18,13 @@ function jss(value) {
     return JSON.stringify(value).replace(/"\/Date\((-?\d+)\)\/"/g, '"\\/Date($1)\\/"');
 }
 
+// The debtor as the control-bodies service reads it (GetKO), made from the bridges' debtor data (DebtorFullInfo).
+function regulationDebtor(d) {
+    d = d || {};
+    return JSON.stringify({ name: d['полноеИмя'] || '', inn: d['инн'] || '', ogrn: d['огрн'] || '', snils: d['снилс'] || '',
+        address: { addressText: (d['юрАдрес'] || {})['полныйАдрес'] || '' }, addressPostal: { addressText: d['почтАдрес'] || '' } });
+}
+
 // Fills the blanks of model from defaults (a new record gets the fields the bridge reads back).
 function merge(model, defaults) {
     model = model || {};
