@@ -25,6 +25,18 @@ function regulationDebtor(d) {
         address: { addressText: (d['юрАдрес'] || {})['полныйАдрес'] || '' }, addressPostal: { addressText: d['почтАдрес'] || '' } });
 }
 
+// The debtor's parameters in the shape the debtor updates read (DebtorPropsInfo), started from the bridges' debtor data
+// (DebtorFullInfo, which has no sex and no passport parts: those are filled in by the user).
+function debtorProps(d) {
+    d = d || {};
+    var a = d['юрАдрес'] || {}, born = String(d['датаРожд'] || '').split('.');
+    return { lastName: d['фамилия'] || '', firstName: d['имя'] || '', middleName: d['отчество'] || '', sex: false,
+        dateBirth: born.length === 3 ? born[2] + '-' + born[1] + '-' + born[0] : null, placeBirth: d['местоРожд'] || '', inn: d['инн'] || '',
+        snils: d['снилс'] || '', ogrnip: d['огрн'] || '', passport: { serial: '', number: '', givenCode: '', givenBy: '', givenDate: null },
+        address: { PostIndex: a['индекс'] || '', Subject: a['субъект'] || '', City: a['город'] || '', Street: a['улица'] || '', House: a['дом'] || '',
+            Building: a['корпус'] || '', Office: a['квартира'] || '', AddressString: a['полныйАдрес'] || '' } };
+}
+
 // Fills the blanks of model from defaults (a new record gets the fields the bridge reads back).
 function merge(model, defaults) {
     model = model || {};
