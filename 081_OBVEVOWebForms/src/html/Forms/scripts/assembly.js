@@ -9,41 +9,55 @@ function say(value) {
     el('answer').appendChild(document.createTextNode(value == null ? '' : (typeof value === 'string' ? value : JSON.stringify(value))));
 }
 
-function meetingDate() { return meeting ? String(meeting.AssemblyDate || meeting.assemblyDate || meeting.датаСобрания || '') : ''; }
-function meetingId() { return meeting ? String(meeting.Id || meeting.id || meeting.AssemblyId || meeting.assemblyId || '') : ''; }
+function meetingDate() { return meeting ? String(meeting.датаСобрания || '') : ''; }
+function meetingId() { return meeting ? String(meeting.idСобрания || '') : ''; }
 
 function loadMeetings() {
     meetings = parse(ext.GetAssemblyListByManProcByType()) || parse(ext.GetAssembliesByManProc()) || [];
     table('meetings', meetings, function (m) {
-        meeting = parse(ext.GetAssemblyJsonByIdAndSetAssemblyCacheInAMA(String(m.Id || m.id || m.AssemblyId || m.assemblyId))) || m;
+        meeting = parse(ext.GetAssemblyJsonByIdAndSetAssemblyCacheInAMA(String(m.assembly_id))) || m;
         fields('meeting', meeting);
         el('inReport').checked = !!ext.GetShowInManagerReportValue(meetingId());
     });
 }
 
-// The participants of the meeting's kind, for the notices and the bulletins.
+// The participants of the meeting's kind as of today, for the notices and the bulletins.
 function participants() {
-    if (meetingKind === 'worker') { return parse(ext.GetWorkersForNotification(meetingDate())) || []; }
-    return parse(ext.GetCreditorsForNotification(meetingDate())) || [];
+    var today = JSON.stringify(new Date());
+    if (meetingKind === 'worker') { return parse(ext.GetWorkersForNotification(today)) || []; }
+    return parse(ext.GetCreditorsForNotification(today)) || [];
+}
+
+// The meeting's address chosen among the addresses the form offers for a meeting on that date (day: yyyy/MM/dd H:mm).
+function addresses(target, day, edit) {
+    el('address').innerHTML = '';
+    choice('address', 'Адрес собрания', parse(ext.GetCustomAddress(day, edit)), target, 'адресСобрания', 'typeName', 'address');
 }
 
 function assemblyStart() {
     document.body.innerHTML = '<div id="phone"></div><div id="meetings"></div><h4>Собрание</h4><div id="meeting"></div>' +
-        '<label><input type="checkbox" id="inReport"> в отчёт управляющего</label><div id="meetingButtons"></div>' +
+        '<div id="address"></div><label><input type="checkbox" id="inReport"> в отчёт управляющего</label><div id="meetingButtons"></div>' +
         '<h4>Участники</h4><div id="members"></div><h4>Документы</h4><label><input type="checkbox" id="package"> пакетом</label> ' +
         '<label>Папка <input id="folder"></label><div id="documents"></div><h4>ЕФРСБ и сайт</h4><div id="efrsb"></div><pre id="answer"></pre>';
     el('phone').appendChild(document.createTextNode(ext.GetDebtorName() + ', ' + ext.GetDebtorAddress() + '; ' + ext.GetManagerWorkAddress() + ', ' + ext.GetManagerPhone()));
     loadMeetings();
     el('inReport').onclick = function () { ext.SaveShowInManagerReportValue(el('inReport').checked, meetingId()); };
+    var fresh = null;
     button('meetingButtons', 'Новое собрание', function () {
-        meeting = parse(ext.CreateNewAssembly(JSON.stringify({ AssemblyDate: '', Address: ext.GetCustomAddress('', false) }))) || {};
+        var day = prompt('Дата и время собрания (ГГГГ/ММ/ДД ЧЧ:ММ)', '');
+        if (day) { fresh = { датаСобрания: day }; addresses(fresh, day, false); }
+    });
+    button('meetingButtons', 'Создать', function () {
+        if (!fresh) { return; }
+        meeting = parse(ext.CreateNewAssembly(JSON.stringify(fresh))) || {};
+        fresh = null;
         fields('meeting', meeting);
         loadMeetings();
     });
-    button('meetingButtons', 'Сохранить', function () { ext.UpdateMemberInfo(JSON.stringify(meeting)); ext.OnSaveAndGoToAgenda(false); });
+    button('meetingButtons', 'Сохранить', function () { if (meeting) { ext.SaveToAMA(JSON.stringify(meeting)); ext.OnSaveAndGoToAgenda(false); } });
     button('meetingButtons', 'Удалить', function () { if (meeting) { ext.DeleteAssembly(); meeting = null; fields('meeting', {}); loadMeetings(); } });
     button('meetingButtons', 'Инициатор', function () { say(ext.GetCreditorInitiatorFromLookup()); });
-    button('meetingButtons', 'Адрес собрания', function () { say(ext.GetCustomAddress(meetingDate(), true)); });
+    button('meetingButtons', 'Адрес собрания', function () { if (meeting) { addresses(meeting, meetingDate(), true); } });
     button('meetingButtons', 'Повестка', function () { say(ext.GetProceduresAgenda() + '\n' + ext.GetProcedureAgendaFull()); });
     button('meetingButtons', 'Вопрос в отчёт', function () { ext.SetTrueShowInManagerReportValueIfAddedQuestion(JSON.stringify(meeting || {}), meetingId()); });
     button('meetingButtons', 'Время приёма', function () {
@@ -57,7 +71,7 @@ function assemblyStart() {
     button('members', 'Комитет кредиторов', function () { say(ext.GetCommCreditors(JSON.stringify(meeting || {}))); });
     button('members', 'Представитель', function () {
         var name = prompt('ФИО представителя', '');
-        if (name) { say(ext.CreateNewRepresentative(JSON.stringify({ name: name, assemblyId: meetingId() }))); }
+        if (name) { say(ext.CreateNewRepresentative(JSON.stringify({ fullName: name }))); }
     });
     button('members', 'Изменить контакт', function () { say(ext.EditContact(prompt('Участник (JSON)', '{}') || '{}')); });
     button('members', 'Работники', function () { ext.OpenWorkerProps(); });
@@ -67,7 +81,8 @@ function assemblyStart() {
     button('documents', 'Уведомления в PDF', function () {
         var folder = el('folder').value;
         if (!ext.ValidatePath(folder)) { ext.AskAndCreateDirectory(folder); }
-        ext.SaveNotificationAsPDF(JSON.stringify(participants()), el('package').checked, JSON.stringify({ path: folder }));
+        ext.SaveNotificationAsPDF(JSON.stringify(participants()), el('package').checked,
+            JSON.stringify({ путьДоФХ: folder, открытьПапкуПослеСохранения: true, генерироватьПакетно: el('package').checked }));
     });
     button('documents', 'Бюллетени', function () { ext.GenerateBulletinPackage(JSON.stringify(participants()), true); });
     button('documents', 'Лист голосования', function () { ext.GenerateVoteList(); });
