@@ -2,7 +2,7 @@
 // 132 ManagerReportPreviewForm: managerReportPreviewPersonal.index.html). The report's data, the sections' settings,
 // the recipients, the output folder, the report made through Word or PDF, and the dialogs that edit the data behind
 // the report (their answers come through window.externalObj, after which the report is read again).
-var report = {}, settings = {}, recipients = {}, personal = false;
+var report = {}, state = {}, settings = {}, recipients = {}, personal = false;
 
 // The bridge's answers are JSON, or plain text where it gives a path or a message.
 function data(text) {
@@ -24,22 +24,27 @@ function printTable(value) {
     return '<table border="1">' + rows + '</table>';
 }
 
-// The personal preview (ManagerReportPreviewForm) gives its content by sections; the other reads the report whole
-// and the two registries in the background.
+// The personal preview (ManagerReportPreviewForm) gives its content by sections and keeps the report's state (the
+// report its buttons act on); the other answers the report and the two registries in the background.
 function loadReport() {
-    report = data(personal ? ext.GetContentModel() : ext.GetViewContent(el('date').value)) || {};
-    el('report').innerHTML = printTable(data(ext.GetHeaderInfo())) + printTable(report) + printTable(data(ext.GetManagerSign()));
-    if (!personal) {
-        var registry = function (text) { el('report').innerHTML += printTable(data(text)); };
-        answer(ext.GetCreditorRegistyContent(), registry);
-        answer(ext.GetCurrentRegistryContent(), registry);
+    var part = function (text) { el('report').innerHTML += printTable(data(text)); };
+    el('report').innerHTML = printTable(data(ext.GetHeaderInfo())) + printTable(data(ext.GetManagerSign()));
+    if (personal) {
+        state = data(ext.GetReportStatus()) || {};
+        say('status', state);
+        return;
     }
-    say('status', ext.GetReportStatus());
+    answer(ext.GetViewContent(el('date').value), function (text) { report = data(text) || {}; part(text); });
+    answer(ext.GetCreditorRegistyContent(), part);
+    answer(ext.GetCurrentRegistryContent(), part);
 }
+
+// The personal preview answers its folder dialog and recipients in the background, the other at once.
+function later(value, done) { if (personal) { answer(value, function (text) { done(data(text)); }); } else { done(data(value)); } }
 
 function folder() {
     var path = el('folder').value;
-    if (!ext.ValidatePath(path)) { path = ext.AskAndCreateDirectory(path) || path; }
+    if (!ext.ValidatePath(path)) { ext.AskAndCreateDirectory(path); }
     return path;
 }
 
@@ -55,11 +60,11 @@ function previewStart() {
     el('folder').value = ext.GetFoldersForReportDocs() || '';
     settings = { sections: data(ext.GetSectionsSettings()) };
     fields('settings', settings);
-    recipients = { list: data(ext.GetDefaultSelectedRecipients()) || [] };
-    fields('recipients', recipients);
+    recipients = { list: [] };
+    later(ext.GetDefaultSelectedRecipients(), function (list) { recipients.list = list || []; fields('recipients', recipients); });
     say('options', ext.GetReportPreviewOptions());
     loadReport();
-    if (ext.GetSupportActive() === 'false') { ext.ShowShowInactiveSupportWarning(); }
+    if (personal && ext.GetSupportActive() === 'false') { ext.ShowShowInactiveSupportWarning(); }
     var reload = function (id) { if (id) { answer(id, loadReport); } };
     actions('dialogs', ['OpenManagerProps', 'OpenContactForm', 'OpenManagerProcedurePropsMainTab', 'OpenManagerProcedurePropsMainTabRestructuring',
         'OpenManagerProcedurePropsInventoryInfo', 'OpenManagerProcedurePropsEstimateInfo', 'OpenManagerProcedurePropsRegistryOwner',
@@ -67,31 +72,40 @@ function previewStart() {
         'OpenManagerProcedurePropsRegistrySummary', 'OpenManagerProcedurePropsMemoTab', 'EditFAResults',
         'OperCreditorRegistryDataAboutTK', 'OpenDebtorProps', 'OpenDateReport', 'OpenDebtorPropsAccountsTab', 'OpenDebtorPropsPhysicalTab',
         'OpenDebtorBankCards', 'OpenManagerReportAttachedDocsForm', 'OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor',
-        'OpenFormInfoAboutFADebtorPhysical', 'OpenFormRestructuringPlanInfo', 'OpenSubsidiaryForm', 'OpenDebtorWorkersProps',
-        'PrepareDocumentsForMyArbitr', 'OpenDocSignForm', 'OpenReportSettings'], reload);
+        'OpenFormInfoAboutFADebtorPhysical', 'OpenSubsidiaryForm', 'OpenDebtorWorkersProps', 'OpenReportSettings'], reload);
+    if (personal) { actions('dialogs', ['OpenFormRestructuringPlanInfo', 'PrepareDocumentsForMyArbitr', 'OpenDocSignForm'], reload); }
     actions('sections', ['OpenAccountingSummarySection', 'OpenCreditorRegistrySection', 'OpenBankruptEstateSection',
         'OpenBankruptEstatePersonalSection', 'OpenCurrentClaimsSection', 'OpenCreditorMeetingSection', 'OpenDebtorDebtsSection',
         'OpenActionsSection', 'OpenMailsSection']);
     if (!personal) { actions('dialogs', ['OpenSuggestionVUForm'], reload); }
-    if (ext.GetOpenMassReportVisibility()) { actions('sections', ['OpenMassReportForm'], reload); }
+    if (personal && ext.GetOpenMassReportVisibility()) { actions('sections', ['OpenMassReportForm'], reload); }
     button('recipientButtons', 'Выбрать получателей', function () { ext.OnClickSelectDocumentRecipient(); });
     button('recipientButtons', 'Карточка получателя', function () {
         var r = recipients.list[recipients.list.length - 1];
         if (r) { reload(ext.OpenContactProps(r.contact_id || r.id || '')); }
     });
-    button('recipientButtons', 'Контролирующий орган', function () { say('answer', ext.GetKO(JSON.stringify(report))); });
-    button('folderButtons', 'Выбрать папку', function () { el('folder').value = ext.OpenFolderDialog(el('folder').value) || el('folder').value; });
+    button('recipientButtons', 'Контролирующий орган', function () { say('answer', ext.GetKO(regulationDebtor(report.должник))); });
+    button('folderButtons', 'Выбрать папку', function () {
+        later(ext.OpenFolderDialog(el('folder').value), function (path) { if (path) { el('folder').value = path; } });
+    });
     button('folderButtons', 'Открыть папку', function () { ext.OpenFolder(el('folder').value); });
     button('buttons', 'Обновить', loadReport);
-    button('buttons', 'В Word', function () { say('answer', ext.PrintReport(reportHtml(), el('sign').checked, folder(), true, el('mailOut').value)); });
-    button('buttons', 'В PDF', function () { say('answer', ext.PrintReportInPDF(reportHtml(), el('sign').checked, folder(), true, el('mailOut').value)); });
-    button('buttons', 'Редактировать', function () { say('answer', ext.EditReport(reportHtml(), el('sign').checked, el('mailOut').value)); });
+    button('buttons', 'В Word', function () { say('answer', ext.PrintReport(reportHtml(), el('sign').checked, folder(), true)); });
+    button('buttons', 'В PDF', function () { say('answer', ext.PrintReportInPDF(reportHtml(), el('sign').checked, folder(), true)); });
+    // The personal preview makes the report's document itself, for its recipients and outgoing number.
+    button('buttons', 'Редактировать', function () {
+        var names = [];
+        for (var i = 0; i < recipients.list.length; i++) { names.push(recipients.list[i].title || ''); }
+        say('answer', personal ? ext.EditReport(names.join(', '), el('sign').checked, el('mailOut').value) : ext.EditReport(reportHtml(), el('sign').checked));
+    });
     button('buttons', 'В исходящие', function () { say('answer', ext.AddMailOut(JSON.stringify(recipients.list), el('mailOut').value)); });
-    button('buttons', 'Приложения (Мой арбитр)', function () { reload(ext.OpenAttachedDocsArbitrForm(JSON.stringify(report))); });
-    button('buttons', 'Отправка кредиторам', function () { reload(ext.OpenReportSentCreditorsForm(JSON.stringify(report))); });
-    button('buttons', 'Дата утверждения', function () { ext.UpdateReportApproveDate(JSON.stringify(report)); });
-    button('buttons', 'Открыть отчёт', function () { if (ext.IsReportDocExist(JSON.stringify(report)) !== 'false') { ext.OpenReport(JSON.stringify(report)); } });
-    button('buttons', 'Инструкция', function () { ext.OpenInstruction(String(ext.IsAMALite())); });
+    if (personal) {
+        button('buttons', 'Приложения (Мой арбитр)', function () { reload(ext.OpenAttachedDocsArbitrForm(JSON.stringify(state))); });
+        button('buttons', 'Отправка кредиторам', function () { reload(ext.OpenReportSentCreditorsForm(JSON.stringify(state))); });
+        button('buttons', 'Дата утверждения', function () { ext.UpdateReportApproveDate(JSON.stringify(state)); });
+        button('buttons', 'Открыть отчёт', function () { if (ext.IsReportDocExist(JSON.stringify(state)) !== 'false') { ext.OpenReport(JSON.stringify(state)); } });
+    }
+    button('buttons', 'Инструкция', function () { ext.OpenInstruction(personal ? String(ext.IsAMALite()) : ''); });
 }
 
 // Called by the form before it closes.
