@@ -1,6 +1,7 @@
 // Shared by the pages of html/Forms: the form's bridge (window.external in the WebBrowser, the host object
-// "external" in WebView2), the model JSON shown as fields and read back, lists as tables, a button per
-// bridge method, and the answers to the bridge's background requests (window.externalObj.success/fail).
+// "external" in WebView2), the model JSON shown as fields and read back, lists as tables, the items a bridge hands
+// over offered as a choice, a button per bridge method, and the answers to the bridge's background requests
+// (window.externalObj.success/fail).
 var ext = window.chrome && window.chrome.webview ? window.chrome.webview.hostObjects.sync.external : window.external;
 
 function parse(text) {
