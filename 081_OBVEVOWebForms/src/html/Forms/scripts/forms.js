@@ -60,7 +60,7 @@ function fields(box, model) {
 }
 
 function field(box, obj, key) {
-    if (chosen(obj, key)) { return; }
+    if (isChoice(obj, key)) { return; }
     var value = obj[key];
     if (value !== null && typeof value === 'object') {
         var group = document.createElement('fieldset');
@@ -93,14 +93,14 @@ function field(box, obj, key) {
 // A choice among the items the bridge hands over: a select showing each item's name (a key of the item or a
 // function of it); picking one puts the item's id key into obj[key], or the item itself where id is not given,
 // and hands the item to after. fields() leaves obj[key] to the select.
-var choices = [];
-function chosen(obj, key) {
-    for (var i = 0; i < choices.length; i++) { if (choices[i][0] === obj && choices[i][1] === key) { return true; } }
+var choiceKeys = [];
+function isChoice(obj, key) {
+    for (var i = 0; i < choiceKeys.length; i++) { if (choiceKeys[i][0] === obj && choiceKeys[i][1] === key) { return true; } }
     return false;
 }
 function choice(box, text, list, obj, key, name, id, after) {
     list = list || [];
-    if (!chosen(obj, key)) { choices.push([obj, key]); }
+    if (!isChoice(obj, key)) { choiceKeys.push([obj, key]); }
     var select = document.createElement('select');
     select.options[0] = new Option('', '');
     var current = obj[key] && id ? obj[key] : JSON.stringify(obj[key]);
