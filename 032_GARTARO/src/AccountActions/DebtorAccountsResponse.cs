@@ -5,7 +5,7 @@ namespace AccountActions
 {
     /// <summary>
     /// What the debtor accounts tab gives its page after an account was added or edited: the accounts' rows and the
-    /// account to select. Written from the tab (UCDebtorAccountsTab.AddNewDebtorAccount/EditDebtorAccount).
+    /// account to select.
     /// </summary>
     class DebtorAccountsResponse
     {

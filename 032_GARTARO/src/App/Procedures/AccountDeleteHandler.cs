@@ -10,7 +10,7 @@ namespace App.Procedures
 {
     /// <summary>
     /// Deletes the chosen debtor accounts from the accounts tab, beside AccountBlockHandler: for a user with
-    /// edit rights and after the user confirms. Written from the tab that calls it.
+    /// edit rights and after the user confirms.
     /// </summary>
     internal class AccountDeleteHandler
     {

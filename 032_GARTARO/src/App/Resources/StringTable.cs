@@ -1,9 +1,7 @@
 using System;
 
-// The accessors of App.Resources.StringTable that the 110_App files linked here (the registry check
-// Reporting.ReportBuilder2, its Reporting.Records rows and RecordHelper.Rows) call. Declared from the
-// call sites: the packed string data is not part of the sources, so every accessor goes through
-// DecodeString, which throws NotSupportedException. Nothing is decoded.
+// The hidden string table of the registry check (Reporting.ReportBuilder2, its Reporting.Records rows
+// and RecordHelper.Rows): every accessor goes through DecodeString, which decodes nothing.
 namespace App.Resources
 {
     internal static class StringTable

@@ -7,7 +7,6 @@ namespace GARTARO.Data.CS.CustomMessageBox
     /// <summary>
     /// A message box with up to three buttons of the caller's texts (an empty text leaves its button out)
     /// and, when asked, a "don't show again" box; CustomButtonResult tells which button closed it.
-    /// Written from its callers (the living-wage repayments, the account blocking, 132's messages).
     /// </summary>
     public class FormMessageCustomButtons : Form
     {

@@ -6,7 +6,7 @@ namespace GARTARO.Data.CS.CustomMessageBox
 {
     /// <summary>
     /// A message box with the standard buttons and icon of MessageBox and a "don't show again" box
-    /// (DontShowAgain). Written from its callers (the warnings of the main program).
+    /// (DontShowAgain).
     /// </summary>
     public class FormMessageWithCheckBox : Form
     {

@@ -7,8 +7,7 @@ namespace GARTARO.Data.CS.CustomMessageBox
 {
     /// <summary>
     /// A message box whose text holds a link: the part of the text from linkStart, linkLength long,
-    /// opens the link (a page, a file or a mailto address). Written from its callers (the main
-    /// program's warnings that point at an instruction, a sample file or the support address).
+    /// opens the link (a page, a file or a mailto address).
     /// </summary>
     public static class LinkMessageBox
     {

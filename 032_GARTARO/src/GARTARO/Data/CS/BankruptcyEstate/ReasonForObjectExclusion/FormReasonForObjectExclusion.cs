@@ -7,7 +7,6 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ReasonForObjectExclusion
     /// <summary>
     /// Edits the reason an object of the procedure is excluded from the bankruptcy estate. It starts
     /// with the reason given; after OK, ReasonForExclusion holds the edited text (empty when cleared).
-    /// Written from its callers.
     /// </summary>
     public class FormReasonForObjectExclusion : Form
     {

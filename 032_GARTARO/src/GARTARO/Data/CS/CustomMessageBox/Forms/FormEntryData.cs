@@ -6,7 +6,7 @@ namespace GARTARO.Data.CS.CustomMessageBox.Forms
 {
     /// <summary>
     /// Asks for the date of the next court session of a procedure (DateTimeCourt; DateTime.MinValue
-    /// until OK is pressed). The date cannot precede the procedure's start. Written from its callers.
+    /// until OK is pressed). The date cannot precede the procedure's start.
     /// </summary>
     public class FormEntryData : Form
     {

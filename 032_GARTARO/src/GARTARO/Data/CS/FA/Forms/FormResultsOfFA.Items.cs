@@ -4,7 +4,7 @@ using OBVEVO.Domain.FA;
 
 namespace GARTARO.Data.CS.FA.Forms
 {
-    // The combo boxes' items and the checks of the form: written from their calls in FormResultsOfFA.cs.
+    // The combo boxes' items and the checks of the form.
     public partial class FormResultsOfFA
     {
         private static void BindItems<T>(ComboBox comboBox, readable<T>[] items)

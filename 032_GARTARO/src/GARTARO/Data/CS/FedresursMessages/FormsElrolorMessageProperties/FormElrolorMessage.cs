@@ -8,8 +8,7 @@ namespace GARTARO.Data.CS.FedresursMessages.FormsElrolorMessageProperties
 {
     /// <summary>
     /// One register notice, opened from the list of FormElrolorMessages: its number, type, publication date and
-    /// revision, the notice's text and the stored message as it came from the register. Written from its caller;
-    /// controls are built in code.
+    /// revision, the notice's text and the stored message as it came from the register; controls are built in code.
     /// </summary>
     public class FormElrolorMessage : Form
     {

@@ -6,7 +6,6 @@ namespace GARTARO.Data.CS.ImportBankAccount.Base
     /// <summary>
     /// Turns text pasted from a spreadsheet into models: the text is checked, cut into rows of cells,
     /// header rows are skipped, and each row that passes its check becomes a model numbered by its line.
-    /// Written from its one parser (ImportAccountsFromBufferExcel) and the accounts tab that calls it.
     /// </summary>
     public abstract class BaseClipboardParser<T> where T : class
     {

@@ -7,7 +7,6 @@ namespace GARTARO.Data.CS.ImportBankAccount.Base
     /// <summary>
     /// Holds models sorted by the flags of their validation status: each model is validated as it is added
     /// and filed under every flag its status holds; the indexer gives the models with any of the flags asked.
-    /// Written from its one collection (DebtorAccountSortedByValidationCollection) and the accounts tab.
     /// </summary>
     public abstract class BaseSortedValidatableCollection<TModel, TStatus> where TStatus : struct, Enum
     {

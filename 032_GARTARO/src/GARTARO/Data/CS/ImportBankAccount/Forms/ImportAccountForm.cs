@@ -4,7 +4,7 @@ namespace GARTARO.Data.CS.ImportBankAccount.Forms
 {
     /// <summary>
     /// Asks the user to copy the table of accounts to the clipboard before the accounts tab reads it (OK), and
-    /// names the columns it must hold. Written from the accounts tab's call and ImportAccountsFromBufferExcel's columns.
+    /// names the columns it must hold.
     /// </summary>
     public class ImportAccountForm : Form
     {

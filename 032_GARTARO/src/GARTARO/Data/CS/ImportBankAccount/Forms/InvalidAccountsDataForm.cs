@@ -10,7 +10,7 @@ namespace GARTARO.Data.CS.ImportBankAccount.Forms
     /// <summary>
     /// Tells the user what the check of the pasted accounts found (banks not found, close dates missing, accounts
     /// the debtor has already, how many are ready) and asks whether to import the accounts that are ready.
-    /// FormInfo gives the data back with the banks as they stand. Written from DebtorAccountValidationHelper's calls.
+    /// FormInfo gives the data back with the banks as they stand.
     /// </summary>
     public class InvalidAccountsDataForm : Form
     {

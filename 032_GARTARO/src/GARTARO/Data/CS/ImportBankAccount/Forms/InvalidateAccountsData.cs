@@ -5,7 +5,7 @@ namespace GARTARO.Data.CS.ImportBankAccount.Forms
     /// <summary>
     /// What the check of the imported accounts found, as the invalid-data dialog shows it: the bank names no bank
     /// was found for, the accounts that lack their close date, those the debtor has already and how many are ready.
-    /// Written from DebtorAccountValidationHelper, which fills it and reads the dialog's answer back.
+    /// DebtorAccountValidationHelper fills it and reads the dialog's answer back.
     /// </summary>
     public class InvalidateAccountsData
     {

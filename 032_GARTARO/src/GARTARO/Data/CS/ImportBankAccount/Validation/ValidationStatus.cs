@@ -4,7 +4,6 @@ namespace GARTARO.Data.CS.ImportBankAccount.Validation
 {
     /// <summary>
     /// What the check of an imported account found; an account can have several problems at once.
-    /// Written from the collection that sets the flags and the helpers and accounts tab that read them.
     /// </summary>
     [Flags]
     public enum ValidationStatus

@@ -137,7 +137,6 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report
             activeList.AddGroup(GetDefaultGroup(itemsByGroupId, SystemItemGroups.CashAssets)); // Денежные средства
             activeList.AddGroup(GetDebtGroup(debtorDebts)); // Дебиторская задолженность
             activeList.AddGroup(GetDefaultGroup(itemsByGroupId, SystemItemGroups.ShortInvestments)); // Краткосрочные финансовые вложения
-            // НДС only where the settings keep it (AVAT)
             if (OBVEVO.Common.Settings.Instance.AVAT)
             {
                 activeList.AddGroup(GetDefaultGroup(itemsByGroupId, SystemItemGroups.NDS, hideGroupWithoutObjects: true)); // НДС

@@ -11,7 +11,7 @@ namespace GARTARO.Data.CS.UserPermission.Forms
     /// <summary>
     /// The program's users (Pro and ProPlus editions): the list, a new user, a user's profile, the user's roles in
     /// the work groups (ProPlus) and the removal of a user. With a manager id only that manager's users are listed.
-    /// Written from the main program's call; laid out like the other permission dialogs.
+    /// Laid out like the other permission dialogs.
     /// </summary>
     public class FormUserListEnterprise : Form
     {

@@ -13,7 +13,7 @@ using OBVEVO.Common;
 namespace GARTARO.Data.CS.UserPermission.Forms
 {
     /// <summary>
-    /// The dialogs UserPermissionController and FormUserRolesList open, written from their calls: the work-group list,
+    /// The dialogs UserPermissionController and FormUserRolesList open: the work-group list,
     /// the help on access levels, the user's profile and the choice of a user's role in a work group. Their layout is
     /// built in code: a column of captioned fields over an OK/Cancel row.
     /// </summary>

@@ -7,8 +7,7 @@ namespace GARTARO.Data.CS.Managers.ELKProps.Controller
 {
     /// <summary>
     /// The manager's personal-account (ЕЛК) data a bank module asks for: whether the manager has the account, and its
-    /// e-mail and phone. Written from the special-account module's call; the dialog edits a copy, so the caller's data
-    /// changes only on OK.
+    /// e-mail and phone. The dialog edits a copy, so the caller's data changes only on OK.
     /// </summary>
     public class ELKController
     {
