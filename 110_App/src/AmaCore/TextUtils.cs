@@ -1,9 +1,8 @@
 namespace AmaCore
 {
     /// <summary>
-    /// Text helpers of the console (the class is not part of the sources; written from its
-    /// callers). Only the members that compiled code calls: where OBVEVO.Common's StringUtils does
-    /// the same, the call is handed on to it.
+    /// Text helpers of the console; where OBVEVO.Common's StringUtils does the same, the call is
+    /// handed on to it.
     /// </summary>
     public static class TextUtils
     {

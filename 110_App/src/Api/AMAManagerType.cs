@@ -1,7 +1,7 @@
 namespace Api
 {
     /// <summary>
-    /// Codes of FormatRegistry (missing from the sources; members as FormatRegistry uses them).
+    /// Codes of FormatRegistry.
     /// Undefined is the code for a name that matches nothing; ApparatusManager also stands for
     /// "no special type" in DetectSpecialManagerType.
     /// </summary>

@@ -1,7 +1,5 @@
-// Accessors of App.Resources.StringTable that the callers use and the three partial files
-// (StringTable.cs, .2.cs, .3.cs) do not hold. Generated from the call sites: the index, offset
-// and length of these entries in the packed data are not known, so they pass NotInSources.
-// The string data is not part of the sources; every accessor goes through DecodeString, which throws.
+// Accessors beside those of StringTable.cs, .2.cs and .3.cs; their entries' place in the packed data
+// is unknown (NotInSources), and every accessor goes through DecodeString, which throws.
 namespace App.Resources
 {
     internal partial class StringTable

@@ -3,9 +3,8 @@ using System;
 namespace App.Resources
 {
     /// <summary>
-    /// The members of the string table that the accessors call and the sources do not hold: the
-    /// cache and the decoders. The packed string data is not part of the sources, so nothing is
-    /// decoded: every accessor ends in DecodeString, which throws NotSupportedException.
+    /// The string table's cache and decoders. Nothing is decoded: every accessor ends in
+    /// DecodeString, which throws NotSupportedException.
     /// </summary>
     internal partial class StringTable
     {

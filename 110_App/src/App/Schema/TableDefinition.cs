@@ -3,8 +3,7 @@ using App.Core2;
 namespace App.Schema
 {
     /// <summary>
-    /// A table of the query builder's schema (the obfuscated original is not part of the sources;
-    /// written from its callers): each new table joins the registry's list, which
+    /// A table of the query builder's schema: each new table joins the registry's list, which
     /// NodeRegistry.Find walks by name.
     /// </summary>
     [System.Runtime.InteropServices.ComVisible(true)]

@@ -59,13 +59,9 @@ namespace OBVEVO.Domain.CreditorMeetings.Initiator {
 }
 
 namespace OBVEVO.Domain.Debtor {
-    /// <summary>
-    /// Values start at 1, so 0 matches no named member.
-    /// </summary>
     public enum DebtorLeaderType {
         Physical = 1,
         Juradical = 2,
-        // apph2: no leader given (the value 0 the other two leave free).
         NotDefined = 0,
     }
 }

@@ -51,8 +51,7 @@ namespace OBVEVO.Domain.Logs
         BankCards,
 
         /// <summary>
-        /// The mass-media publications of the register (032 MassMediaController); its stored label is written here,
-        /// nothing else names one.
+        /// The mass-media publications of the register (032 MassMediaController).
         /// </summary>
         [LogInfo("Публикации в СМИ")]
         MassMediaPublications,

@@ -7,7 +7,6 @@ namespace OBVEVO.Domain.ManagerProcedure
 		/// </summary>
 		Definition,
 		Resolution,
-		// r3c:
 		Honor = 2
 	}
 }

@@ -8,7 +8,7 @@ namespace OBVEVO.Domain.ManagerProcedure
 		Active = 0,
 		Completed,
 		ProductionFinished,
-		// r3c: the status the procedure card gives a moved procedure until it is set again
+		// the status the procedure card gives a moved procedure until it is set again
 		Unknown = -1,
 	}
 }

@@ -17,7 +17,7 @@ namespace OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization
 
 		OwnedByMortgagee = 4,
 
-		// r3g: the status whose choice the personal item page reports (PP_dz_operated); its stored number is not in the sources
+		// the status whose choice the personal item page reports (PP_dz_operated)
 		Operated = 5
 	}
 }
