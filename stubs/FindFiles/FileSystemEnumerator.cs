@@ -1,7 +1,6 @@
-// Stand-in for FindFiles.FileSystemEnumerator, which no package registry serves; written from its
-// callers (the content sync of the data exchange, which reads the *.bnd files of a folder). Each
-// match is an array: [0] the full path of a file that fits the pattern, [1] its size in bytes.
-// Only the members the callers use.
+// Stand-in for FindFiles.FileSystemEnumerator, with which the content sync of the data exchange reads
+// the *.bnd files of a folder. Each match is an array: [0] the full path of a file that fits the
+// pattern, [1] its size in bytes. Only the members the callers use.
 using System;
 using System.Collections.Generic;
 using System.IO;

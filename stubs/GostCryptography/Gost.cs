@@ -1,8 +1,7 @@
-// Stand-in for GostCryptography, the GOST algorithms over the CryptoPro CSP, which no package
-// registry serves. Only the members the callers use. The GOST R 34.11-2012 (256) hash does the real
-// work through BouncyCastle. GOST private keys stay in the CSP's key containers, a host program that
-// is not on this machine: signing with one throws CryptographicException, as the library does
-// when the CSP is missing.
+// Stand-in for GostCryptography, the GOST algorithms over the CryptoPro CSP. Only the members the
+// callers use. The GOST R 34.11-2012 (256) hash does the real work through BouncyCastle. GOST private
+// keys stay in the CSP's key containers, a host program that is not on this machine: signing with one
+// throws CryptographicException, as the library does when the CSP is missing.
 using System;
 using System.Security.Cryptography;
 using System.Security.Cryptography.X509Certificates;

@@ -1,4 +1,4 @@
-// Stand-in for Mvp.Xml's XIncludingReader (Mvp.Xml.XInclude), which no package registry serves.
+// Stand-in for Mvp.Xml's XIncludingReader (Mvp.Xml.XInclude).
 // It reads the whole document, replaces each xi:include element by the document (parse="xml",
 // the default) or the text (parse="text") its href names, relative to the including file, or by
 // the children of its xi:fallback when that fails, and then reads the result like any XmlReader.

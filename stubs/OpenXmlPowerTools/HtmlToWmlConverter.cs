@@ -1,4 +1,4 @@
-// Stand-in for OpenXmlPowerTools (not served by any registry): an HTML page as a Word document.
+// Stand-in for OpenXmlPowerTools: an HTML page as a Word document.
 // ReadAsXElement reads the page through HtmlAgilityPack as XHTML. ConvertHtmlToWml writes one
 // Word paragraph per block (p, div, headings, list items), keeps b/strong, i/em and u as run
 // formatting and br as line breaks, turns tables into Word tables and puts the pictures whose

@@ -1,4 +1,4 @@
-// Stand-in for OpenXmlPowerTools (not served by any registry): the XML names the callers use and
+// Stand-in for OpenXmlPowerTools: the XML names the callers use and
 // the part reader GetXDocument, with only the members the callers use.
 using System.IO;
 using System.Xml.Linq;

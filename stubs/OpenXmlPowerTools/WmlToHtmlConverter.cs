@@ -1,4 +1,4 @@
-// Stand-in for OpenXmlPowerTools (not served by any registry): a Word document as an XHTML page.
+// Stand-in for OpenXmlPowerTools: a Word document as an XHTML page.
 // Paragraphs become p (headings stay p with the style name as their class), runs keep bold,
 // italic and underline as inline styles, line breaks and tabs are kept, tables become tables of
 // their cells' paragraphs, and each picture goes to the settings' ImageHandler, whose element

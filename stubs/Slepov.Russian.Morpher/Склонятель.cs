@@ -1,8 +1,8 @@
-// Stand-in for the Slepov Russian Morpher declension library (Slepov.Russian.Morpher), which no
-// package registry serves. It holds only the members the callers use and declines with its own
-// suffix rules for Russian: a person's full name (surname, first name, patronymic, by gender) in
-// the six cases, the leading noun phrase of a title ("Арбитражный суд города Москвы"), and the
-// agreement of a noun with a count. There is no dictionary: unusual words keep their ending.
+// Stand-in for the Slepov Russian Morpher declension library (Slepov.Russian.Morpher). It holds only
+// the members the callers use and declines with its own suffix rules for Russian: a person's full
+// name (surname, first name, patronymic, by gender) in the six cases, the leading noun phrase of a
+// title ("Арбитражный суд города Москвы"), and the agreement of a noun with a count. There is no
+// dictionary: unusual words keep their ending.
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -1,6 +1,6 @@
 // Stand-in for the amount-in-words part of the Slepov Russian Morpher library
-// (Slepov.Russian.СуммаПрописью), which no package registry serves: numbers and sums written out in
-// Russian words with own rules. Only the members the callers use.
+// (Slepov.Russian.СуммаПрописью): numbers and sums written out in Russian words with own rules.
+// Only the members the callers use.
 using System;
 using System.Collections.Generic;
 using System.Text;

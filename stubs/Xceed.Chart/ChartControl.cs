@@ -1,6 +1,5 @@
-// Stand-in for Xceed.Chart (Xceed Chart for WinForms, commercial, not served by any registry):
-// the chart control, which draws its charts and labels on screen or into a bitmap. Written from
-// the callers.
+// Stand-in for Xceed.Chart (Xceed Chart for WinForms, commercial): the chart control, which draws
+// its charts and labels on screen or into a bitmap.
 using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;

@@ -1,5 +1,4 @@
-// Stand-in for Xceed.Chart (Xceed Chart for WinForms, commercial, not served by any registry):
-// charts, axes and series, written from the callers.
+// Stand-in for Xceed.Chart (Xceed Chart for WinForms, commercial): charts, axes and series.
 using System;
 using System.Collections.Generic;
 using System.Drawing;

@@ -1,5 +1,5 @@
-// Stand-in for Xceed.Chart (Xceed Chart for WinForms, commercial, not served by any registry):
-// enums and the small setting objects the callers fill in. Written from the callers.
+// Stand-in for Xceed.Chart (Xceed Chart for WinForms, commercial): enums and the small setting
+// objects the callers fill in.
 using System;
 using System.Drawing;
 

@@ -1,7 +1,6 @@
-// Stand-in for Xceed.DockingWindows (Xceed Docking Windows for WinForms, commercial, not served
-// by any registry): a layout manager that docks tool windows at the left of a host control beside
-// its client control, and folds a window to a narrow strip when it is set to hide itself. Written
-// from the callers.
+// Stand-in for Xceed.DockingWindows (Xceed Docking Windows for WinForms, commercial): a layout manager
+// that docks tool windows at the left of a host control beside its client control, and folds a
+// window to a narrow strip when it is set to hide itself.
 using System;
 using System.Collections.Generic;
 using System.Drawing;

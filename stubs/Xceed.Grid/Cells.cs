@@ -1,5 +1,4 @@
-// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial, not served by any registry):
-// the cells of the rows, written from the callers.
+// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial): the cells of the rows.
 using System;
 using System.ComponentModel;
 using System.Drawing;

@@ -1,5 +1,4 @@
-// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial, not served by any registry):
-// the lists of columns, rows, cells and groups, written from the callers.
+// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial): the lists of columns, rows, cells and groups.
 using System;
 using System.Collections;
 using System.Linq;

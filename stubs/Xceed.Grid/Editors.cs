@@ -1,5 +1,5 @@
-// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial, not served by any registry):
-// the cell editors, WinForms controls the grid places over the edited cell. Written from the callers.
+// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial): the cell editors, WinForms controls
+// the grid places over the edited cell.
 using System;
 using System.ComponentModel;
 using System.Data;

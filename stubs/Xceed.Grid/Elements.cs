@@ -1,5 +1,4 @@
-// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial, not served by any registry):
-// the base classes of everything the grid draws, written from the callers.
+// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial): the base classes of everything the grid draws.
 using System;
 using System.ComponentModel;
 using System.Drawing;

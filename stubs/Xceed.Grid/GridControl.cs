@@ -1,8 +1,7 @@
-// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial, not served by any registry):
-// the grid control. It lays out and draws the rows of its DetailGrid model itself over a plain
-// WinForms control, with scroll bars, the current row and selection, sorting by header click,
-// collapsible groups and detail grids, and cell editing through editor controls. Written from
-// the callers.
+// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial): the grid control. It lays out and
+// draws the rows of its DetailGrid model itself over a plain WinForms control, with scroll bars, the
+// current row and selection, sorting by header click, collapsible groups and detail grids, and cell
+// editing through editor controls.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -1,6 +1,5 @@
-// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial, not served by any registry):
-// groups and the grid model (columns, rows, binding, sorting, grouping, detail grids), written
-// from the callers.
+// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial): groups and the grid model (columns,
+// rows, binding, sorting, grouping, detail grids).
 using System;
 using System.Collections;
 using System.Collections.Generic;

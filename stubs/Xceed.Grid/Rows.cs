@@ -1,5 +1,4 @@
-// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial, not served by any registry):
-// the rows of a grid, written from the callers.
+// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial): the rows of a grid.
 using System;
 using System.ComponentModel;
 using System.Drawing;

@@ -1,5 +1,4 @@
-// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial, not served by any registry):
-// enums, event arguments and interfaces of the grid, written from the callers.
+// Stand-in for Xceed.Grid (Xceed Grid for WinForms, commercial): enums, event arguments and interfaces of the grid.
 using System;
 using System.Drawing;
 

@@ -1,5 +1,5 @@
-// Stand-in for Xceed.SmartUI.Controls (Xceed SmartUI for WinForms, commercial, not served by any
-// registry): menus, status bar, task pane and checked list, written from the callers.
+// Stand-in for Xceed.SmartUI.Controls (Xceed SmartUI for WinForms, commercial): menus, status bar,
+// task pane and checked list.
 using System;
 using System.ComponentModel;
 using System.Drawing;

@@ -1,5 +1,5 @@
-// Stand-in for Xceed.SmartUI.Controls (Xceed SmartUI for WinForms, commercial, not served by any
-// registry): the toolbar and its tools, written from the callers.
+// Stand-in for Xceed.SmartUI.Controls (Xceed SmartUI for WinForms, commercial): the toolbar and its
+// tools.
 using System;
 using System.ComponentModel;
 using System.Drawing;

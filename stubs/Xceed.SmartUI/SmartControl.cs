@@ -1,6 +1,5 @@
-// Stand-in for Xceed.SmartUI (Xceed SmartUI for WinForms, commercial, not served by any registry):
-// the control that lays out, draws and clicks smart items, and the item collection. Written
-// from the callers.
+// Stand-in for Xceed.SmartUI (Xceed SmartUI for WinForms, commercial): the control that lays out,
+// draws and clicks smart items, and the item collection.
 using System;
 using System.Collections;
 using System.Collections.Generic;

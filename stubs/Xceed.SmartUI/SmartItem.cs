@@ -1,5 +1,5 @@
-// Stand-in for Xceed.SmartUI (Xceed SmartUI for WinForms, commercial, not served by any registry):
-// the items shown by smart controls, written from the callers.
+// Stand-in for Xceed.SmartUI (Xceed SmartUI for WinForms, commercial): the items shown by smart
+// controls.
 using System;
 using System.ComponentModel;
 using System.Drawing;

@@ -1,4 +1,4 @@
-// Stand-in for Xceed.SmartUI (Xceed SmartUI for WinForms, commercial, not served by any registry):
+// Stand-in for Xceed.SmartUI (Xceed SmartUI for WinForms, commercial):
 // the style names the callers set; the stand-in draws every style the same plain way.
 namespace Xceed.SmartUI.UIStyle
 {

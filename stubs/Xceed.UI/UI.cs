@@ -1,5 +1,5 @@
-// Stand-in for Xceed.UI (Xceed's shared look-and-feel assembly, commercial, not served by any
-// registry): the styles and header states the grid and its callers use. Written from its callers.
+// Stand-in for Xceed.UI (Xceed's shared look-and-feel assembly, commercial): the styles and header
+// states the grid and its callers use.
 using System;
 using System.Drawing;
 

@@ -1,5 +1,5 @@
-// Stand-in for Xceed.Utils (Xceed's shared utility assembly, commercial, not served by any
-// registry): the list base class the grid's collections derive from. Written from its callers.
+// Stand-in for Xceed.Utils (Xceed's shared utility assembly, commercial): the list base class the
+// grid's collections derive from.
 using System;
 using System.Collections;
 using System.Collections.Generic;

@@ -1,6 +1,6 @@
-// Stand-in for fASN1.NET, an ASN.1 (DER) reader that no package registry serves. Only the members
-// the callers use (reading the time of a timestamp token): the DER tree as tags with children,
-// generalized times with their text. The parsing is done by BouncyCastle.
+// Stand-in for fASN1.NET, an ASN.1 (DER) reader. Only the members the callers use (reading the time
+// of a timestamp token): the DER tree as tags with children, generalized times with their text. The
+// parsing is done by BouncyCastle.
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
