@@ -21,9 +21,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 {
     /// <summary>
     /// The receivables section of the individuals' report (Сведения_о_дебиторке), with per-debtor
-    /// comments, court and claim details, and the shares of the total. Written after 032's
-    /// DebtReportBuilder (the same section over the same DeptorsDebt rows, for 032's report models),
-    /// with the report buffer's variant the report window uses.
+    /// comments, court and claim details, and the shares of the total.
     /// </summary>
     class DebtorDebtData
     {

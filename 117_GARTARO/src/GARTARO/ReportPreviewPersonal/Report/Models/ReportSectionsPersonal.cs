@@ -6,8 +6,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.Models
 {
     // The individuals' report sections that hold this report's own element classes (Вопрос_собрания,
     // ТекущиеТребованияОчередь, ТребованиеКредитора, ДоговорСпециалиста, ПлатежнаяИнформация,
-    // ДатыСудебногоДела). Their members are those of GARTARO.Data.CS's sections of the same name plus
-    // the ones the individuals' data collection sets.
+    // ДатыСудебногоДела).
 
     public class Собрание
     {
