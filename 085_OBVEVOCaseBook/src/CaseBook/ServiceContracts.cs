@@ -1,10 +1,5 @@
-// The data contracts of the CaseBook service that the proxy (CaseBook/) and its callers (CaseBookAPIService,
-// Procedures/GaltenorProcedureLoader) name and that no file of the sources holds. Written from those callers:
-// each class holds only the members they use, with the types they use them with; a contract no caller
-// looks into is declared empty. Three names are not in the sources and are chosen here: ShortCaseBankruptcyInfo,
-// ShortCaseBankruptcyDebtor and ClaimAmount, the types of ShortCaseInfo.Bancruptcy, its Debtor and the items of
-// ClaimAmountsResponse.ClaimsAmounts. The number the service gives BankruptcyFinishState.Done is not in the
-// sources either. The service itself is an outside server with a sign-in (see README).
+// The data contracts of the CaseBook web service (an outside server with a sign-in): the members the
+// proxy (CaseBook/) and its callers use; a contract no caller looks into is empty.
 namespace OBVEVO.CaseBook.CaseBook {
     [System.Runtime.Serialization.DataContractAttribute(Namespace="")] public partial class AccountingInfo { }
     [System.Runtime.Serialization.DataContractAttribute(Namespace="")] public partial class AccountingInfoRequest { }

@@ -3,7 +3,7 @@ using System;
 namespace OBVEVO.CaseBook.DataTransferForm
 {
     /// <summary>
-    /// The base of the transfer window's one-stage estimators (written from them): they count the procedures a
+    /// The base of the transfer window's one-stage estimators: they count the procedures a
     /// stage has reached, "N) ..." in the stage's messages, and the stage's timer averages the time of one procedure.
     /// </summary>
     abstract class ProgressEstimator

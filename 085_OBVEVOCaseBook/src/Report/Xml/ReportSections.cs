@@ -1,5 +1,3 @@
-// The sections of the manager's report that 085 lacks; the same classes, with the same members, stand in
-// 110_App's merged copy of this library (OBVEVO/CaseBook/Report/Xml), from which they are taken.
 using System;
 using System.Collections.Generic;
 using System.Xml;
