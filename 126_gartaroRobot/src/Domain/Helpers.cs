@@ -29,9 +29,8 @@ namespace GARTARO.Robot
     public static class DbCommandExtensions
     {
         /// <summary>
-        /// Adds a parameter whose type the provider takes from the value. The given SQL hands dates to date
-        /// columns as short-date text (ToShortDateString), which Jet turns into the column's date and PostgreSQL
-        /// refuses as text: such a text is bound as the date it stands for.
+        /// Adds a parameter whose type the provider takes from the value; a short-date text is bound as the
+        /// date it stands for.
         /// </summary>
         public static void AddWithValue(this IDbCommand command, string name, object value)
         {
