@@ -3,7 +3,7 @@ using System.Windows.Forms;
 namespace OBVEVO.SharpUtils;
 
 /// <summary>
-/// Runs the ajax call of the debtor page (its options object) through AjaxRequest. Written from its callers.
+/// Runs the ajax call of the debtor page (its options object) through AjaxRequest.
 /// </summary>
 public class DebtorAjaxHelper
 {
