@@ -37,8 +37,8 @@ namespace GARTARO.Domain
         /// </summary>
         Makings = 4,
 
-        // r4x: the default accounts a procedure import adds when no transactions are imported
-        // (104 ImportProcedureController.AddDefaultDataIfNotExist); values not in the sources.
+        // the default accounts a procedure import adds when no transactions are imported
+        // (104 ImportProcedureController.AddDefaultDataIfNotExist)
         AccountSpecialExpenses = 5,
         AccountDepositary = 6,
         AccountNsi = 7,

@@ -20,7 +20,7 @@ namespace GARTARO.Domain
         /// </summary>
         Ignored,
 
-        // apph2: the backup reminder the program sets itself, before the user confirms it.
+        // The backup reminder the program sets itself, before the user confirms it.
         NotConfirmed
     }
 }

@@ -42,7 +42,7 @@ namespace OBVEVO.Domain.BackgroundTasks
 
         /// <summary>
         /// Completed with a warning: a status the program's background-task view waits on like
-        /// Completed (no copy of this list held it; 7 collides with no other status).
+        /// Completed.
         /// </summary>
         CompletedWithWarning
     }
