@@ -4,7 +4,7 @@ namespace OBVEVO.Common.CS.UI.Dialogs
 {
 	/// <summary>
 	/// The folder picker the living-wage repayments and the packet requests open: a title, the folder it starts in,
-	/// Show with its owner, and the folder chosen. Written from its callers over the framework's folder browser.
+	/// Show with its owner, and the folder chosen.
 	/// </summary>
 	public class FolderSelectDialog
 	{

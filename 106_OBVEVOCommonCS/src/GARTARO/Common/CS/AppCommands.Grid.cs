@@ -1,7 +1,7 @@
 namespace GARTARO.Common.CS
 {
-    // apph4: the grid commands a list control sends to its controller, as the lookup
-    // controllers (086) match them by string.
+    // The grid commands a list control sends to its controller; the lookup controllers (086)
+    // match them by string.
     public sealed partial class AppCommands
     {
         public const string ResizeCtrl = "ResizeCtrl";
