@@ -32,7 +32,7 @@ namespace GALRIRIX.Economic.Objects.AccountTransactions
 
         private void ChooseDeptorAccount()
         {
-            // The chosen account stays in Tag, its text is only shown, as in UCOutcome.
+            // The chosen account stays in Tag; its text is only shown.
             object account = GetDeptorAccount();
             ControlsInput.txtDeptorAccount.Tag = account;
             ControlsInput.txtDeptorAccount.Text = account == null ? string.Empty : account.ToString();
