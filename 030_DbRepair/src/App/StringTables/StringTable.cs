@@ -1,6 +1,4 @@
-// Declarations of the hidden string table accessors that the repair tool calls (generated from the
-// call sites). The string data is not part of the sources: every accessor goes through Decode,
-// which decodes nothing.
+// The repair tool's hidden string table: every accessor goes through Decode, which decodes nothing.
 namespace App.StringTables
 {
     internal static class StringTable
