@@ -1,9 +1,7 @@
 using System;
 
-// The accessors of App.Resources.StringTable that the 110_App files compiled here (the exposure dialog,
-// the EFRSB classes dialog, the exposure category and stage lists) call. Declared from the call sites:
-// the packed string data is not part of the sources, so every accessor goes through DecodeString,
-// which throws NotSupportedException. Nothing is decoded.
+// The hidden string table of the exposure dialogs and lists: every accessor goes through
+// DecodeString, which decodes nothing.
 namespace App.Resources
 {
     internal static class StringTable
