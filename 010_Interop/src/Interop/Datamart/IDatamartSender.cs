@@ -646,8 +646,7 @@ namespace Interop.Datamart
         ManagCreationLetterAccountRequestUnkownBA,
         // 032 court directory sync: the courts updated from the register
         SPR_COURT_UPDATE,
-        // the main program (132/140): the sections its forms, controllers and bridges send that no
-        // other copy of this list holds under any name, in the order the build first met them
+        // the main program (132/140): the sections its forms, controllers and bridges send
         syntLoadComponent,
         DMAssemblies,
         UseParallelPresentation,
@@ -741,16 +740,16 @@ namespace Interop.Datamart
         ManagerPrint,
         // 032 GARTARO.Data.CS: the payment of the claims secured by a pledged item, confirmed
         dmsBankruptcyEstateExpensesForSecuringCollateralProperty,
-        // apph3: sections the main program sends and no copy of the enum holds
+        // the main program's sections
         OpenDependentsFromTransaction = 9301,
         dmssEditCourtBankKU = 9302,
         dmssEditCourtBankFU = 9303,
-        // apph4: the report statuses the report preview sends (ReportPreviewBridge)
+        // the report statuses the report preview sends (ReportPreviewBridge)
         РазделМайПроцедура_Отчеты_Утвердить_Один = 4401,
         РазделМайПроцедура_Отчеты_ОтправкаКредиторам = 4402,
         РазделМайПроцедура_Отчеты_ПометитьСохраненным_Один = 4403,
         РазделМайПроцедура_Отчеты_передан_АУ = 4404,
-        // r3h: 032's receivable form (FormDebtorDebtProps): sale income, exclusion, bidding preparation
+        // 032's receivable form (FormDebtorDebtProps): sale income, exclusion, bidding preparation
         LegalCase_Debtor_Debt_ClickRegisterProceeds = 8801,
         Debtor_DebtFromAccountExclusionClick = 8802,
         Debtor_DebtFromMassExlusionCheckbox = 8803,
@@ -758,16 +757,15 @@ namespace Interop.Datamart
         Debtor_BiddingPrepares_ProceduralStart = 8805,
         Debtor_BiddingPrepares_StageProcessing = 8806,
         ClickOpenHelpDebtorPrepareBidding = 8807,
-        // r3c: the newspaper publication (032 RegisterKommersantController) and the register's new entry (032 FormRegisterInfo)
+        // the newspaper publication (032 RegisterKommersantController) and the register's new entry (032 FormRegisterInfo)
         MANUAL_OPERATION_PLACE_AD_IN_KOMMERSANT = 9551,
         Section320_Registration_Reg = 9552,
-        // r3g: the registry summary panel's copy of its sums (RegistryClaimsPanelBottom)
+        // the registry summary panel's copy of its sums (RegistryClaimsPanelBottom)
         DMAMAStat330UC = 9330,
-        // r3g: the builder's mass repayment by building object and by chosen claims (032 BuildingMassRepaymentBO)
+        // the builder's mass repayment by building object and by chosen claims (032 BuildingMassRepaymentBO)
         DMDevRegMassRepayByObj = 9331,
         DMDevRegMassRepayByClaims = 9332,
-        // r3b: the sections the bank-statement module's host (038 rmyf bind_ama) sends for the module's lot events;
-        // values not in the sources
+        // the sections the bank-statement module's host (038 rmyf bind_ama) sends for the module's lot events
         DMS_MOD_RMYF_BANKSTATEMENT_SETTLLOTS = 9601,
         DMS_MOD_RMYF_DECIDE_APPROVED = 9602,
         DMS_MOD_RMYF_RETORG_DECIDE_LOWERMINPRICE = 9603,
