@@ -1,6 +1,4 @@
 // Sends a diagnostic report (the error details and the collected files) to the support address.
-// No part holds it; written from its callers (the main program's DiagnosticReporter and
-// DiagnosticsSendTask), which set the address from the settings and then call Send.
 namespace OBVEVO.Support {
 	using System;
 	using System.IO;

@@ -151,7 +151,7 @@ namespace valvinia.mod.rmyf
         Получить_выписку_запрос_сообщить_об_успешном_получении,
         выписка_ошибка,
         выписка_долго,
-        // r3b: the lot events 038's bind_ama maps to statistic sections
+        // The lot events bind_ama maps to statistic sections
         Подготовка_торгов,
         Одобрить_заявку_даже_при_нулевом_обеспечении,
         Переторгнуть_проигравших_по_цене_ниже_минимальной,

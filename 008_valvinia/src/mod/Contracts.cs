@@ -2,8 +2,7 @@ using System;
 using System.Collections.Generic;
 
 // Contract between the host program and its modules (each module runs in its own AppDomain, so the
-// data classes are serializable). Written from the callers: the host registry Modules, the module
-// base class Module and the host notifiers that build Процедура/АУ/Должник.
+// data classes are serializable).
 namespace valvinia.mod
 {
     public interface IModule
@@ -52,7 +51,7 @@ namespace valvinia.mod
         СудП,
         ВнешнееУправления = Внешнее_управление,
         Реализация = Конкурсное_производство,
-        // apph8: the members ElectrSKController (132) returns
+        // The values ElectrSKController returns
         АУ = СудП + 1,
         НРИ,
         Реструктуризация
