@@ -1,6 +1,4 @@
-// Declarations of the hidden string table accessors that the licence library calls (generated from
-// the call sites). The string data is not part of the sources: every accessor goes through Decode,
-// which decodes nothing.
+// The hidden string table of the licence library: every accessor goes through Decode, which decodes nothing.
 namespace StringTables
 {
     internal static class StringTable

@@ -23,8 +23,7 @@ namespace GALRIRIX.KmImport
 
             int item_count = (int)menum.Count();
 
-            // 1C numbers the values from 1, so items 1..Count are read; with Count 5 the array
-            // holds items 1..5.
+            // 1C numbers the values from 1 to Count.
             IEnumItem[] enumItems = new IEnumItem[item_count];
 
             MetadataItemEnum menumitem = new MetadataItemEnum(Server1C);

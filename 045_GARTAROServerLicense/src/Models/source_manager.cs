@@ -7,8 +7,7 @@ namespace GARTARO.ServerLicense.Models
     {
         Key,
         User,
-        // r3h: the managers' source that the manager-search form sends with a new manager (132 names it
-        // ama_pro_licenses, 140 GALRIRIX_MAIN); its value is not in the sources.
+        // The source the manager-search form sends with a new manager.
         ama_pro_licenses,
     }
 }

@@ -1,5 +1,4 @@
-// Declarations of the hidden string table accessors that MessageInfo (taken from 110_App) calls.
-// The string data is not part of the sources: every accessor goes through amdd, which decodes nothing.
+// The hidden string table MessageInfo reads: every accessor goes through amdd, which decodes nothing.
 namespace App.Resources
 {
     internal static class StringTable
