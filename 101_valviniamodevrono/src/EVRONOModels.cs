@@ -1,7 +1,6 @@
 using System;
 
-// Data the host hands the evrono module (serializable: they cross the module's AppDomain). Written
-// from the host code that fills them and the module code that reads them.
+// Data the host hands the evrono module (serializable: they cross the module's AppDomain).
 namespace valvinia.mod.evrono
 {
     [Serializable]

@@ -5,8 +5,7 @@ namespace valvinia.mod.evrono
 {
     /// <summary>
     /// What the host hands the evrono module (Связь_с_LORDATEC): procedure, practitioner and debtor
-    /// data, the mail registers and the file store. Written from the module's calls and the host
-    /// implementations (134 Tested_over_gartaro, 038 bind_ama.Методы, 058 Method).
+    /// data, the mail registers and the file store.
     /// </summary>
     public interface IMethod : IDisposable
     {

@@ -6,7 +6,7 @@ namespace valvinia.mod.evrono
     /// <summary>
     /// The evrono module as the host wrapper (134 valvinia.mod.evrono.Module) calls it across its
     /// AppDomain: package import/export/sign forms, the exchange-folder run and the web session of
-    /// the local abrd page. Written from those calls.
+    /// the local abrd page.
     /// </summary>
     public interface IModule : valvinia.mod.IModule
     {

@@ -1,6 +1,5 @@
 // The classes of the FNS report file (Файл, its document and the shared person types) that the
-// schema-generated file held and the converter fills. Written from their callers: only the
-// members the converter uses, the Russian names being the XML names.
+// converter fills; the Russian names are the XML names.
 namespace GARTARO.FnsReportPreviewPersonal {
     using System.Xml.Serialization;
 

@@ -131,9 +131,6 @@ namespace Interop.Instruction
         /// overload.
         /// </summary>
         RegulationOrgPacketRequestInstruction = 65,
-        /// <summary>
-        /// Pages the callers open that the list above lacks; the last five are other names of pages listed above.
-        /// </summary>
         AboutEnterprise = 66,
         AccountRecognitionAndOpeningInstruction = 67,
         ActionsDocuments = 68,
@@ -208,6 +205,7 @@ namespace Interop.Instruction
         МассаВсе = 137,
         ПЛАН_РЕСТРУКТУРИЗАЦИИ = 138,
         ЭтапProcessWork = 139,
+        // Other names of pages above.
         Instruction_49 = FormDataAboutMessageEfrsb,
         Instruction_ExportImportProcedure = ExportImportProcedure,
         MaintenanceDatabase = Maintenance,

@@ -188,8 +188,7 @@ namespace GARTARO.DBHelpers
             builder.ApplicationName = connectionSettings.ApplicationName;
            
             builder.Pooling = connectionSettings.Pooling;
-            // 0 means no command timeout, so long queries are never cut off by the client. Npgsql
-            // puts no limit on a connection's lifetime, which the old ConnectionLifeTime = 0 asked for.
+            // 0 means no command timeout, so long queries are never cut off by the client.
             builder.CommandTimeout = 0;
 
             // Pool bounds are written only when pooling is on; otherwise the builder defaults stay

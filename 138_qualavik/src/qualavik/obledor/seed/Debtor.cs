@@ -3,8 +3,7 @@ using System;
 namespace qualavik.obledor.seed
 {
     /// <summary>
-    /// Реквизиты должника для заявки на открытие спецсчетов (written from its callers: the host
-    /// row mappers and the module's DebtorInfoMapper).
+    /// Реквизиты должника для заявки на открытие спецсчетов.
     /// </summary>
     [Serializable]
     public class РеквизитыДолжника
