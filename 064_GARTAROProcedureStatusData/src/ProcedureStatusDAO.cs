@@ -290,7 +290,7 @@ namespace GARTARO.ProcedureStatus.Data
                     try
                     {
                         this.DeleteFromManagerProcedureFinish(manProcId, transaction);
-                        // Deleting the finish row and returning the status to IN_WORK are
+                        // Deleting the finish row and returning the status to Active are
                         // committed together. If no finish row exists, the delete affects nothing
                         // and the status is still reset.
                         this.UpdateManagerProcedureStatus(manProcId, ProcedureFinishStatus.Active, transaction);

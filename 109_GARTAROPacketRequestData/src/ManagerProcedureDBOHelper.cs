@@ -267,8 +267,8 @@ namespace GARTARO.PacketRequest.Data {
 			// The release step falls back to the appointment data, which may itself have fallen
 			// back to the opening data. This order of the three blocks must be kept.
 			manProcInfo.DeceasedInfo.FoundationType = (DocumentOnInproductionProcedure)manProcInfo.DeceasedFoundation;
-			// UNDEFINED is compared after casting the stored short; a null column was read as 0,
-			// so 0 is presumably UNDEFINED, but that depends on the enum definition.
+			// Aforemention (-1) is compared after casting the stored short; a null column read as 0
+			// gives Solution, not Aforemention.
 			if (manProcInfo.DeceasedInfo.FoundationType == OBVEVO.Domain.ManagerProcedure.DocumentOnInproductionProcedure.Aforemention) {
 				manProcInfo.DeceasedInfo.FoundationTypeDeclension = manProcInfo.AssigneeManagerInfo.FoundationTypeDeclension;
 				manProcInfo.DeceasedInfo.CourtNameDeclension = manProcInfo.AssigneeManagerInfo.CourtNameDeclension;

@@ -75,7 +75,7 @@ namespace OBVEVO.Model.Assembly
             ContactDS.ContactDataTable creditorsThirdQueueSecondStage = CreditorRegistryBO.GetIncludedBuildingByDate(manProcId, assemblyDate);
             var lstThirdFinding = new List<NotifyMember>();
             // The stage value 100 is passed only for the building-claim pass, with the
-            // IncludedBuilding status text instead of IncludedCompletely, so these entries are
+            // УчастникСтроительства status text instead of КонкурсныйКредитор, so these entries are
             // built differently from the queue-based ones.
             JsonDBFactory.AddCreditorsToList(creditorsThirdQueueSecondStage, lstThirdFinding, statusIncludedBuildings, manProcId, assemblyDate, 100, creditorRegistryDS);
             var creditors = new List<NotifyMember>();
@@ -188,7 +188,7 @@ namespace OBVEVO.Model.Assembly
                 groupId;
             List<MeetingDocumentTemplate> templates = new List<MeetingDocumentTemplate>();
 
-            // For an additional-question meeting, only documents on the builder exclusion list are
+            // For a BuilderCreditors meeting, only documents on the builder exclusion list are
             // taken from groups 14 and 15. These templates are added on top of the general list
             // built below, not in place of it.
             if (assemblyType == AssemblyType.BuilderCreditors)
@@ -213,7 +213,7 @@ namespace OBVEVO.Model.Assembly
             }
 
             // groupId starts at 10 and is changed for the three special meeting types. Other
-            // types, including None and AdditionalQuestion, keep 10.
+            // types, including Creditors and BuilderCreditors, keep 10.
             descriptionGroup = 10;
             groupId = 10;
             if (assemblyType == AssemblyType.Builders)
@@ -229,7 +229,7 @@ namespace OBVEVO.Model.Assembly
                 groupId = 17;
             }
             DocumentGroupValuesDS docsGroup;
-            // Only None and AdditionalQuestion also merge description group 10; with groupId 10
+            // Only Creditors and BuilderCreditors also merge description group 10; with groupId 10
             // this loads the same group twice, and the GroupBy below removes repeated document_id
             // rows. The special types read only their own group.
             if (assemblyType == AssemblyType.Creditors || assemblyType == AssemblyType.BuilderCreditors)
@@ -243,7 +243,7 @@ namespace OBVEVO.Model.Assembly
             }
 
             var excludedIds = GetExcludedAssemblyDocumentIds();
-            // Document 10442 is kept out of sales meetings only. excludedIds is changed in place,
+            // Document 10442 is kept out of Committee meetings only. excludedIds is changed in place,
             // so GetExcludedAssemblyDocumentIds must return a list that allows Add.
             if (assemblyType == AssemblyType.Committee)
             {

@@ -22,7 +22,7 @@ namespace OBVEVO.Model.Assembly
         static void AddCoCreditorsToNotificationList(List<Guid> coCreditorIds, DateTime assemblyDate, CreditorRegistryDS creditorRegistryDS, Guid manProcId)
         {
             log.WarnFormat("JsonDBFactory начали выполнение AddCoCreditorsToNotificationList", Array.Empty<object>());
-            // Only claims flagged not_all_vote are considered. They are grouped by claim_id so
+            // Only claims flagged claim_is_note_vote are considered. They are grouped by claim_id so
             // that one claim shared by several co-creditors is evaluated once for the whole group.
             var notAllVoteIds = creditorRegistryDS.CreditorClaim
                .Where(x => x.claim_is_note_vote == true)
@@ -110,7 +110,7 @@ namespace OBVEVO.Model.Assembly
                 {
                     continue;
                 }
-                // Only contacts of the FIZ_CONTRACT type count as workers. Any other type is
+                // Only contacts of the Person type count as workers. Any other type is
                 // skipped, and it is not recorded in addedIds.
                 if (row.type_id.Equals(DBCommon.GetGuid(DBCommon.ContactType.Person)))
                 {
@@ -169,7 +169,7 @@ namespace OBVEVO.Model.Assembly
         {
             log.WarnFormat("JsonDBFactory начали выполнение CreateWorkerContactToDB", Array.Empty<object>());
             ContactDS.ContactRow contactRow = ContactBO.NewContactRow(contactDS);
-            // The type is set to FIZ_CONTRACT so that the AddWorkersToListForMembers filter picks
+            // The type is set to Person so that the AddWorkersToListForMembers filter picks
             // these new contacts up.
             contactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person);
             contactRow.lastname = worker.lastname;

@@ -319,7 +319,7 @@ WHERE {1} author_id = @author_id
         {
             var sb = new StringBuilder();
 
-            // NoOperation means no filter on the operation type.
+            // None means no filter on the operation type.
             if (query.FilterModel.TaskNameFilter != TaskOperationType.None)
             {
                 sb.AppendWithAnd("task_operation_type = @task_operation_type");

@@ -150,7 +150,7 @@ namespace GARTARO.BackgroundTasks.Tabs
                     return null;
                 }
 
-                // For every status except InNum, the worker is stopped before the update and
+                // For every status except Waiting, the worker is stopped before the update and
                 // restarted after it, so the status is written while the worker is not running.
                 if (establishedStatus != TaskCurrentStatusType.Waiting)
                 {

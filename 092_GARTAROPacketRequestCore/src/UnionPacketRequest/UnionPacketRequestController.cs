@@ -187,7 +187,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             {
                 // With children, the type depends on whether the debtor is included and which
                 // spouses are present. With the debtor included and no current spouse, the result
-                // is ChildAndCExSpousesAndDebtor even if there is no ex-spouse.
+                // is DebtorAndFormerAndChild even if there is no ex-spouse.
                 if (requestObj.HasDebtor)
                     if (requestObj.HasCurrentSpouse && requestObj.HasExSpouse)
                         measureType = MeasureReportType.Union;

@@ -51,8 +51,8 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
 
             var massReportDAO = new MassReportDAO(connection);
 
-            // Only NotComplited entries are processed, so a task resumed from its saved JSON skips
-            // procedures already Complited, Skipped, Empty or in Error.
+            // Only None entries are processed, so a task resumed from its saved JSON skips
+            // procedures already Completed, Skipped, Missed or in Error.
             var generationReports =
                 reportList
                 .ManagerProcedures
@@ -79,7 +79,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
             }
 
             // Fails the whole task only when no procedure in the full list, including ones
-            // completed by an earlier run, is Complited; an empty procedure list also throws,
+            // completed by an earlier run, is Completed; an empty procedure list also throws,
             // since All is true for no elements.
             if (reportList.ManagerProcedures.All(x => CheckIsNotComplited(x.Value)))
             {
@@ -113,7 +113,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                 return;
             }
 
-            // Same all-failed rule as generation: nothing Complited across the whole list makes
+            // Same all-failed rule as generation: nothing Completed across the whole list makes
             // the task fail.
             if (reportList.ManagerProcedures.All(x => CheckIsNotComplited(x.Value)))
             {
@@ -177,7 +177,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                     generationReport = operation.PreparePersonalReportData(item.Key);
 
                     // A null result or a null model means there is nothing to report; the entry is
-                    // marked Empty rather than Error and does not count toward success.
+                    // marked Missed rather than Error and does not count toward success.
                     if (generationReport?.ReportModel == null)
                     {
                         reportList.ManagerProcedures[item.Key].GenerationReportStatus = GenerationReportStatusType.Missed;
@@ -330,8 +330,8 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
                 finally
                 {
                     // The JSON is persisted after every procedure unless cancellation interrupted
-                    // it; a cancelled item is saved only if it already reached Complited, so a
-                    // restart can pick up the remaining NotComplited entries without recording a
+                    // it; a cancelled item is saved only if it already reached Completed, so a
+                    // restart can pick up the remaining None entries without recording a
                     // half-done state.
                     if (!ct.IsCancellationRequested || reportList.ManagerProcedures[item.Key].GenerationReportStatus == GenerationReportStatusType.Completed)
                     {
@@ -407,7 +407,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
 
                 backgroundTasksInfo.AddTaskDetail("Обновление статуса отчета в БД: «Отправлен кредиторам»");
                 // The new status is saved through a separate connection before the entry is marked
-                // Complited, so a save failure leaves it in Error.
+                // Completed, so a save failure leaves it in Error.
                 CreateOrUpdate(reportInfo, backgroundTasksInfo.AuthorId);
                 reportList.ManagerProcedures[item.Key].GenerationReportStatus = GenerationReportStatusType.Completed;
 

@@ -398,7 +398,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
     public static ArbitralDecreeType GeTArbitralDecreeTypeFromXML(string xmlText)
     {
       // Null or empty XML, a deserialization error and a message without an arbitral decree all
-      // give NotApplicable, so callers cannot tell these cases apart.
+      // give None, so callers cannot tell these cases apart.
       if (string.IsNullOrEmpty(xmlText))
         return ArbitralDecreeType.None;
       try
@@ -423,7 +423,7 @@ namespace GARTARO.AutomationEFRSB.Controllers
       if (message?.MessageInfo?.MessageInfo is not ArbitralDecreeModel arbitralDecree)
         return ArbitralDecreeType.None;
       // If the parse fails or ArbitralDecreeInfo is null, type keeps its default value, which is
-      // the enum's zero member and not necessarily NotApplicable.
+      // the enum's zero member and not None.
       System.Enum.TryParse(arbitralDecree.ArbitralDecreeInfo?.Id.ToString(), out ArbitralDecreeType type);
       return type;
     }

@@ -532,7 +532,7 @@ namespace GALRIRIX.Economic.Subjects.Merger
 			return AreEqual(m_Old, m_New) ? ConflictDecision.Equal : ConflictDecision.Conflicted;
 		}
         /// <summary> Метод проверки сходства двух объектов </summary>
-        /// <remarks>Объекты равны, если все поля, указанные em1.SpecifyFields(), равны </remarks>
+        /// <remarks>Объекты равны, если все поля, указанные SubjectMergeSpecifiers.GetMergeSpecifiers(em1), равны </remarks>
         /// <param name="em1">Эталон для сравнения</param>
         /// <param name="em2">Проверяемый объект</param>
         /// <returns> true - если содержание полей равно, иначе false</returns>

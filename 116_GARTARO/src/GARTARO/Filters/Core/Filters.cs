@@ -118,7 +118,7 @@ namespace GARTARO.Filters.Core
 			_last = spec;
 		}
 		/// <summary>
-		/// Same tail append as Add, for the sub-filter chain linked through NextSubFilter.
+		/// Same tail append as Add, for the sub-filter chain linked through parentSpecs.
 		/// </summary>
 		public void AddSubFilter(SubFilter spec)
 		{
