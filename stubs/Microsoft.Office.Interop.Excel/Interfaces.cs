@@ -39,6 +39,7 @@ namespace Microsoft.Office.Interop.Excel
         void Save();
         void SaveAs([Optional] object Filename, [Optional] object FileFormat, [Optional] object Password, [Optional] object WriteResPassword, [Optional] object ReadOnlyRecommended, [Optional] object CreateBackup, [Optional] XlSaveAsAccessMode AccessMode, [Optional] object ConflictResolution, [Optional] object AddToMru, [Optional] object TextCodepage, [Optional] object TextVisualLayout, [Optional] object Local);
         void Close([Optional] object SaveChanges, [Optional] object Filename, [Optional] object RouteWorkbook);
+        void Activate();
     }
     [ComImport, Guid("744236b6-d920-7b2c-cd27-fc917eb43fa8")]
     public interface Sheets : System.Collections.IEnumerable

@@ -47,7 +47,7 @@ namespace Microsoft.Office.Interop.Excel
 
         public Workbook Add([Optional] object Template)
         {
-            var workbook = new WorkbookClass();
+            var workbook = new WorkbookClass { Owner = All };
             if (Template is string path && File.Exists(path)) XlsxFile.Read(workbook, path);
             if (workbook.SheetList.Count == 0) workbook.SheetList.Add(new WorksheetImpl(workbook, "Лист1"));
             All.Add(workbook);
@@ -60,7 +60,7 @@ namespace Microsoft.Office.Interop.Excel
         {
             string path = Path.GetFullPath(Filename);
             if (!File.Exists(path)) throw new COMException("The file " + path + " does not exist.");
-            var workbook = new WorkbookClass { FullName = path };
+            var workbook = new WorkbookClass { FullName = path, Owner = All };
             XlsxFile.Read(workbook, path);
             All.Add(workbook);
             return workbook;
@@ -73,6 +73,7 @@ namespace Microsoft.Office.Interop.Excel
     {
         internal readonly List<WorksheetImpl> SheetList = new List<WorksheetImpl>();
         internal readonly Dictionary<string, RangeImpl> NameList = new Dictionary<string, RangeImpl>(StringComparer.OrdinalIgnoreCase);
+        internal List<WorkbookClass> Owner;
 
         public string FullName { get; internal set; } = "Книга1";
         public Sheets Worksheets => new SheetsImpl(this);
@@ -98,6 +99,12 @@ namespace Microsoft.Office.Interop.Excel
             {
                 SaveAs(Filename is string ? Filename : FullName);
             }
+        }
+
+        /// <summary>Makes this the application's active workbook (its last one).</summary>
+        public void Activate()
+        {
+            if (Owner != null && Owner.Remove(this)) Owner.Add(this);
         }
     }
 

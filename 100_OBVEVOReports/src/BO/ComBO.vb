@@ -95,7 +95,7 @@ Public Class ComBO
             Catch ex As Exception
                 Alert.ShowErrorBox(ex, Nothing)
             Finally
-                If doc IsNot Nothing Then
+                If doc IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(doc) Then
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(doc)
                 End If
                 doc = Nothing
@@ -104,7 +104,7 @@ Public Class ComBO
             cz.Error("Ошибка при открытии Word документа", ex)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Word.Application." & vbCrLf & vbCrLf & "Проверьте, что Microsoft Word корректно установлен на этом компьютере.")
         Finally
-            If wordapp IsNot Nothing Then
+            If wordapp IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(wordapp) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(wordapp)
                 wordapp = Nothing
             End If
@@ -334,7 +334,7 @@ Public Class ComBO
             Catch ex As Exception
                 Alert.ShowErrorBox(ex, Nothing)
             Finally
-                If doc IsNot Nothing Then
+                If doc IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(doc) Then
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(doc)
                 End If
                 doc = Nothing
@@ -343,7 +343,7 @@ Public Class ComBO
             cz.Error("Ошибка при открытии Excel документа", e)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Excel.Application." & vbCrLf & vbCrLf & "Проверьте, что Microsoft Excel корректно установлен на этом компьютере.")
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(excelapp)
+            If System.Runtime.InteropServices.Marshal.IsComObject(excelapp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(excelapp)
             excelapp = Nothing
         End Try
     End Sub

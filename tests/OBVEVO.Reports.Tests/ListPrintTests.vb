@@ -1,0 +1,56 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports DocumentFormat.OpenXml.Packaging
+Imports OBVEVO.Common
+Imports OBVEVO.Data
+Imports OBVEVO.Data.BO
+Imports OBVEVO.Reports.BO
+
+''' <summary>
+''' The sections' list prints (ReportBO) on the same database: the XML each writes, through its template of
+''' xslt/reports, into the document Word or Excel (the stand-ins) opens from the program's temporary folder.
+''' </summary>
+Partial Public Class RegistryAndEstateTests
+
+    ''' <summary>Runs a print; a message box it shows (a missing template, an error) is closed and returned.</summary>
+    Private Shared Function Print(job As Action, pattern As String, ByRef document As String) As List(Of String)
+        Dim boxes As New List(Of String)
+        Dim before = Directory.GetFiles(Settings.Instance.TempFolder, pattern)
+        Using closer As New Timer() With {.Interval = 500}
+            AddHandler closer.Tick, Sub()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name.Contains("MessageBox")).ToList()
+                                            boxes.Add(box.Text)
+                                            box.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            job()
+        End Using
+        document = Directory.GetFiles(Settings.Instance.TempFolder, pattern).Except(before).SingleOrDefault()
+        Return boxes
+    End Function
+
+    <Fact>
+    Public Sub ContactListPrintsTheContactInWord()
+        Dim contacts = ContactBO.GetByFilter(New ContactDS(), _procedureId, _deptorId, String.Empty, New ArrayList(), True)
+        Dim document As String = Nothing
+
+        Assert.Empty(Print(Sub() ReportBO.PrintContactList(contacts.Contact.ToList()), "ContactList_*.doc", document))
+
+        Using package = WordprocessingDocument.Open(document, False)
+            Dim rows = package.MainDocumentPart.Document.Body.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.TableRow)()
+            Assert.Contains(rows, Function(r) r.InnerText.StartsWith("1ПАО Банк"))
+        End Using
+        File.Delete(document)
+    End Sub
+
+    <Fact>
+    Public Sub DebtorListPrintsTheDebtorInExcel()
+        Dim document As String = Nothing
+
+        Assert.Empty(Print(Sub() ReportBO.PrintDeptorList(DeptorBO.GetAll(True, Nothing)), "Список_процедур_*.xls", document))
+
+        Assert.Matches("<td>1</td>\s*<td>ООО ""Ромашка""</td>", File.ReadAllText(document))
+        File.Delete(document)
+    End Sub
+End Class
