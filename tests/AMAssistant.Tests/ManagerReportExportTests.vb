@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 
@@ -38,20 +37,7 @@ Public Class ManagerReportExportTests
 
     <Fact>
     Public Sub TheCitizensReportIsWrittenWithItsSchema()
-        Dim errors As New List(Of String)
-        ' An error ends in the program's message box: closed here, so the test reports it instead of waiting.
-        Using closer As New Timer() With {.Interval = 500}
-            AddHandler closer.Tick, Sub()
-                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name.Contains("MessageBox")).ToList()
-                                            errors.Add(box.Text)
-                                            box.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
-            Hashing.ManagerReportExporter.ExportPersonalReport(ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0), False)
-        End Using
-
-        Assert.Empty(errors)
+        Assert.Empty(MessageBoxes.Closed(Sub() Hashing.ManagerReportExporter.ExportPersonalReport(ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0), False)))
         Dim baseFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "EvvoTo\AMA\ДанныеДляОтчетовАУ\")
         Dim folder = Assert.Single(Directory.GetDirectories(baseFolder, "*" & _debtor))
         Dim schema = Xml.Schema.XmlSchema.Read(New StreamReader(Path.Combine(folder, "actual-report-scheme.xsd")), Nothing)

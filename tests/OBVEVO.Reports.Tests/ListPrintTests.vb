@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Windows.Forms
 Imports DocumentFormat.OpenXml.Packaging
 Imports OBVEVO.Common
 Imports OBVEVO.Data
@@ -12,20 +11,10 @@ Imports OBVEVO.Reports.BO
 ''' </summary>
 Partial Public Class RegistryAndEstateTests
 
-    ''' <summary>Runs a print; a message box it shows (a missing template, an error) is closed and returned.</summary>
+    ''' <summary>Runs a print; returns the message boxes it showed and the new file of the pattern in the temporary folder.</summary>
     Private Shared Function Print(job As Action, pattern As String, ByRef document As String) As List(Of String)
-        Dim boxes As New List(Of String)
         Dim before = Directory.GetFiles(Settings.Instance.TempFolder, pattern)
-        Using closer As New Timer() With {.Interval = 500}
-            AddHandler closer.Tick, Sub()
-                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name.Contains("MessageBox")).ToList()
-                                            boxes.Add(box.Text)
-                                            box.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
-            job()
-        End Using
+        Dim boxes = MessageBoxes.Closed(job)
         document = Directory.GetFiles(Settings.Instance.TempFolder, pattern).Except(before).SingleOrDefault()
         Return boxes
     End Function
