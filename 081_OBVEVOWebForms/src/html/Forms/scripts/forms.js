@@ -1,6 +1,7 @@
 // Shared by the pages of html/Forms: the form's bridge (window.external in the WebBrowser, the host object
-// "external" in WebView2), the model JSON shown as fields and read back, lists as tables, a button per
-// bridge method, and the answers to the bridge's background requests (window.externalObj.success/fail).
+// "external" in WebView2), the model JSON shown as fields and read back, lists as tables, the items a bridge hands
+// over offered as a choice, a button per bridge method, and the answers to the bridge's background requests
+// (window.externalObj.success/fail).
 var ext = window.chrome && window.chrome.webview ? window.chrome.webview.hostObjects.sync.external : window.external;
 
 function parse(text) {
@@ -10,6 +11,31 @@ function parse(text) {
 
 function el(id) {
     return typeof id === 'string' ? document.getElementById(id) : id;
+}
+
+// JSON text for a bridge that reads it with JavaScriptSerializer: its dates ("/Date(ms)/" once parsed) go back
+// as the "\/Date(ms)\/" it reads as a date.
+function jss(value) {
+    return JSON.stringify(value).replace(/"\/Date\((-?\d+)\)\/"/g, '"\\/Date($1)\\/"');
+}
+
+// The debtor as the control-bodies service reads it (GetKO), made from the bridges' debtor data (DebtorFullInfo).
+function regulationDebtor(d) {
+    d = d || {};
+    return JSON.stringify({ name: d['полноеИмя'] || '', inn: d['инн'] || '', ogrn: d['огрн'] || '', snils: d['снилс'] || '',
+        address: { addressText: (d['юрАдрес'] || {})['полныйАдрес'] || '' }, addressPostal: { addressText: d['почтАдрес'] || '' } });
+}
+
+// The debtor's parameters in the shape the debtor updates read (DebtorPropsInfo), started from the bridges' debtor data
+// (DebtorFullInfo, which has no sex and no passport parts: those are filled in by the user).
+function debtorProps(d) {
+    d = d || {};
+    var a = d['юрАдрес'] || {}, born = String(d['датаРожд'] || '').split('.');
+    return { lastName: d['фамилия'] || '', firstName: d['имя'] || '', middleName: d['отчество'] || '', sex: false,
+        dateBirth: born.length === 3 ? born[2] + '-' + born[1] + '-' + born[0] : null, placeBirth: d['местоРожд'] || '', inn: d['инн'] || '',
+        snils: d['снилс'] || '', ogrnip: d['огрн'] || '', passport: { serial: '', number: '', givenCode: '', givenBy: '', givenDate: null },
+        address: { PostIndex: a['индекс'] || '', Subject: a['субъект'] || '', City: a['город'] || '', Street: a['улица'] || '', House: a['дом'] || '',
+            Building: a['корпус'] || '', Office: a['квартира'] || '', AddressString: a['полныйАдрес'] || '' } };
 }
 
 // Fills the blanks of model from defaults (a new record gets the fields the bridge reads back).
@@ -34,6 +60,7 @@ function fields(box, model) {
 }
 
 function field(box, obj, key) {
+    if (isChoice(obj, key)) { return; }
     var value = obj[key];
     if (value !== null && typeof value === 'object') {
         var group = document.createElement('fieldset');
@@ -61,6 +88,37 @@ function field(box, obj, key) {
     label.appendChild(document.createTextNode(key + ' '));
     label.appendChild(input);
     box.appendChild(label);
+}
+
+// A choice among the items the bridge hands over: a select showing each item's name (a key of the item or a
+// function of it); picking one puts the item's id key into obj[key], or the item itself where id is not given,
+// and hands the item to after. fields() leaves obj[key] to the select.
+var choiceKeys = [];
+function isChoice(obj, key) {
+    for (var i = 0; i < choiceKeys.length; i++) { if (choiceKeys[i][0] === obj && choiceKeys[i][1] === key) { return true; } }
+    return false;
+}
+function choice(box, text, list, obj, key, name, id, after) {
+    list = list || [];
+    if (!isChoice(obj, key)) { choiceKeys.push([obj, key]); }
+    var select = document.createElement('select');
+    select.options[0] = new Option('', '');
+    var current = obj[key] && id ? obj[key] : JSON.stringify(obj[key]);
+    for (var i = 0; i < list.length; i++) {
+        select.options[i + 1] = new Option(typeof name === 'function' ? name(list[i]) : list[i][name], String(i));
+        if (String(current) === (id ? String(list[i][id]) : JSON.stringify(list[i]))) { select.selectedIndex = i + 1; }
+    }
+    select.onchange = function () {
+        var item = select.value === '' ? null : list[Number(select.value)];
+        obj[key] = item && id ? item[id] : item;
+        if (after) { after(item); }
+    };
+    var label = document.createElement('label');
+    label.style.display = 'block';
+    label.appendChild(document.createTextNode(text + ' '));
+    label.appendChild(select);
+    el(box).appendChild(label);
+    return select;
 }
 
 // A list as a table with a column per plain field of its rows; clicking a row hands it to onRow.
