@@ -21,10 +21,10 @@ Public Enum ActionTypes
     ''' </summary>
     Mark
     ''' <summary>
-    ''' A task-panel item that runs without first activating its group (132 CommandTask/CommandMenuItem).
+    ''' A task-panel item that runs without first activating its group (CommandTask/CommandMenuItem).
     ''' </summary>
     Acces
-    ' apph3: the group type the navigation tasks test for (a group's own command runs only when the action's is disabled)
+    ' The group type the navigation tasks test for (a group's own command runs only when the action's is disabled)
     AMAGroup = 9301
 End Enum
 
