@@ -326,10 +326,6 @@ Namespace CreditorClaims
     End Function
 
     ''' <summary>
-    ''' The current row is included even when it is not selected, so one row comes back when nothing
-    ''' is selected. Every row of the bound table must be a DocumentArchiveRow, or the cast fails.
-    ''' </summary>
-    ''' <summary>
     ''' The register of an archive document is its document's mail_type; an untyped document goes
     ''' to the outgoing register when untypedAsOutgoing. The recipient starts empty for each document.
     ''' </summary>
@@ -340,6 +336,10 @@ Namespace CreditorClaims
         address = String.Empty
     End Sub
 
+    ''' <summary>
+    ''' The current row is included even when it is not selected, so one row comes back when nothing
+    ''' is selected. Every row of the bound table must be a DocumentArchiveRow, or the cast fails.
+    ''' </summary>
     Private Function GetSelectedArchiveItems(ByVal pdgSender As DataGrid) As List(Of CachedProcedureInfo)
       Dim SelectedRows As New List(Of CachedProcedureInfo)
 

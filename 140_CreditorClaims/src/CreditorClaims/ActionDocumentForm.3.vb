@@ -271,7 +271,7 @@ Partial Public Class ActionDocumentForm
                                     End If
                                     ' When an assembly participant list is loaded, a contact that
                                     ' could vote keeps the right only if it matches a participant
-                                    ' by its full name, as 132's copy does.
+                                    ' by its full name.
                                     If row(5) = True AndAlso participantList.Count > 0 Then
                                         Dim participantItem As AssemblyParticipant =
                                             participantList.FirstOrDefault(Function(item) item.Name = contact.ContactFullName)

@@ -117,16 +117,16 @@ Partial Public Class ActionDocumentForm
     End Sub
 
     ''' <summary>
-    ''' Re-runs the value-changed handler on every parameter cell with no event args, so the handler
-    ''' has to accept Nothing for its second argument.
-    ''' </summary>
-    ''' <summary>
     ''' Compared whole with the lowered sender, as RequestDescriptionBuilder compares creditor names.
     ''' </summary>
     Private Function MatchesSenderName(name As String) As Boolean
         Return name = _mailOutRecord.sender.ToLower()
     End Function
 
+    ''' <summary>
+    ''' Re-runs the value-changed handler on every parameter cell with no event args, so the handler
+    ''' has to accept Nothing for its second argument.
+    ''' </summary>
     Private Sub ValidateParamCells()
         For Each gridRow As Xceed.Grid.DataRow In ctlParamGrid.Grid.DataRows
             OnParamValueChanged(CType(gridRow, CellRow).Cells("value"), Nothing)

@@ -260,7 +260,6 @@ Namespace ManagerProcedureForms
 							' With no unregistered participants loaded, this match is skipped and
 							' the vote stays as derived above.
 							If haveVote AndAlso participants.Count > 0 Then
-								' The participant is found by the contact's full name, as 132's copy does.
 								Dim participant = participants.FirstOrDefault(Function(x) x.Name = contactRow.ContactFullName)
 
 								' A physical person not found among the meeting's

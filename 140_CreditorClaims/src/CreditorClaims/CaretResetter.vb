@@ -1,7 +1,7 @@
 Namespace CreditorClaims
     ''' <summary>
     ''' Puts the caret at the start of an empty masked date box once the box has taken focus (queued by
-    ''' the form with BeginInvoke, as the mail forms do with Select(0, 0)). Written from its callers.
+    ''' the form with BeginInvoke, as the mail forms do with Select(0, 0)).
     ''' </summary>
     Public Class CaretResetter
         Public InputBox As MaskedTextBox

@@ -5,7 +5,7 @@ Namespace CreditorClaims
     ''' <summary>
     ''' Holds the contact row ContactEditForm fills its fields from; a new holder takes over the
     ''' row of the one it is made from. MatchesPassport tells whether a passport category is the
-    ''' contact's. Written from its caller.
+    ''' contact's.
     ''' </summary>
     Public Class ContactFilter
         Public _contact As ContactDS.ContactRow

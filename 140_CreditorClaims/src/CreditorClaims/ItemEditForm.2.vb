@@ -169,7 +169,7 @@ Partial Public Class ItemEditForm
     ''' клонированный объект создаётся, существующий обновляется, затем сохраняются изменения
     ''' во вложенных файлах (файлы нового объекта переносятся в его папку).
     ''' </summary>
-    Private Sub SaveItemData() 'DoFillRow
+    Private Sub SaveItemData()
         Dim row As ItemListDS.ItemListRow = ItemListRow
         row.group_id = GroupIds(comboGroups.SelectedIndex)
         DBCommon.SetDbValue(row, "item_number", txtItemNumber.Text, DBCommon.DBTypeEnum.Integer)
@@ -224,7 +224,6 @@ Partial Public Class ItemEditForm
                 row.json = Newtonsoft.Json.JsonConvert.SerializeObject(_realEstateInfo)
             End If
 
-            ' The exposure tab: category, stage, classification and recipients as LoadItemData(row) reads them.
             Dim exposure As New gartaro.datamart.Данные_вкладки_экспозиция_объекта_КМ
             biddingPreparationPage.DataSave(exposure)
             Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer()

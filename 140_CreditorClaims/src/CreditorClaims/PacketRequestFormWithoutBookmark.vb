@@ -2035,9 +2035,6 @@ Partial Public Class PacketRequestForm
         Return _regulationContactsBO.GetContactListByDebtor(_deptor_id)
     End Function
 
-    ''' <summary>
-    ''' The same licence condition as in ManagerProcedureForms.PacketRequestForm.
-    ''' </summary>
     Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPacketRequest.IsEnableToEditDebtorInn
         Return Not (OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0)
     End Function

@@ -1,6 +1,6 @@
 Namespace CreditorClaims
 ''' <summary>
-''' The register queues M11's claim list treats apart (the values CreditorRegistryView compares the
+''' The register queues CreditorClaimRegistry's claim list treats apart (the values CreditorRegistryView compares the
 ''' filter's queue with): BFL, the queue of a citizen debtor's register, and NotBFL, the third queue
 ''' that a builder debtor's register splits.
 ''' </summary>

@@ -68,7 +68,7 @@ Public Enum KeyChoice
     NewKey = 1
     OldKey = 2
     SupportKey = 3
-    ' r3a: the online variant of AuthorizationForm (the key comes from the licence server).
+    ' The online variant of AuthorizationForm (the key comes from the licence server).
     OnLine = 4
 End Enum
 

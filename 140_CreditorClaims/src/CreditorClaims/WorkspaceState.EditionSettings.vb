@@ -3,8 +3,7 @@ Namespace CreditorClaims
 
         ''' <summary>
         ''' Hands the running edition (ProductEdition) to the settings library, whose edition the application sets at
-        ''' runtime (127 IEditionSettings.ProductEdition; nothing else sets it). Run after each section's view is loaded.
-        ''' Written from its caller (132 MainForm.Sections, as AppSession.Instance.SetEditSettings).
+        ''' runtime (IEditionSettings.ProductEdition; nothing else sets it). Run after each section's view is loaded.
         ''' </summary>
         Public Shared Sub SetEditSettings()
             GARTARO.Settings.CommonSettings.AMASettings.ProductEdition =

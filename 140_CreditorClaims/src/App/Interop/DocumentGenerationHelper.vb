@@ -8,11 +8,10 @@ Imports OBVEVO.RecipientsSerialization
 
 Namespace App.Interop
 ''' <summary>
-''' The steps that DocumentGenerator2 (and 132's DocumentGenerationService) run around
+''' The steps that DocumentGenerator2 and DocumentGenerationService run around
 ''' GenerationBO: the outgoing-registry entries made before the file, the signature, recipient and
 ''' continue-reason parameters, the document archive and the link between a registry entry and its
-''' archived file. Written from those callers and from the action form's in-place path
-''' (ActionDocumentForm.GenerateDocument), which does the same steps on the form's own state.
+''' archived file. ActionDocumentForm.GenerateDocument does the same steps on the form's own state.
 ''' </summary>
 Public NotInheritable Class DocumentGenerationHelper
 
@@ -131,7 +130,7 @@ Public NotInheritable Class DocumentGenerationHelper
         Return New CreditorClaims.ActionDocumentForm.MailOutResult(entry.Item1, entry.Item2)
     End Function
 
-    ''' <summary>The same for 132's action form, whose result type differs; it keeps the name that form's service calls.</summary>
+    ''' <summary>The same for ActionEditForm, whose result type differs; it keeps the name that form's service calls.</summary>
     Public Shared Function CreateReportResponseLetter(ByVal context As GenerationContext, ByVal generator As BaseGenerator, ByVal isRecipientCourt As Boolean,
                                          ByVal owner As IWin32Window) As ManagerProcedureForms.ActionEditForm.MailOutResult
         Dim entry = CreateEntry(generator.ManProcID, DocumentBO.GetRowById(generator.DocumentID).name, context.paramCache.Props)

@@ -1,7 +1,7 @@
 Namespace App.Interop
 ''' <summary>
-''' The answer a page's script call gets back as JSON: {"result": value}. Written from its callers
-''' (the OpenSite and save calls of the browser forms); the names are the ones the pages read.
+''' The answer a page's script call (the OpenSite and save calls of the browser forms) gets back as
+''' JSON: {"result": value}; the names are the ones the pages read.
 ''' </summary>
 Public Class ResultHolder(Of T)
 

@@ -1,7 +1,7 @@
 Namespace App.Messaging
 ''' <summary>
-''' A failed script call's answer as JSON: {"result": value, "error": message}. Written from its
-''' callers; the page tells failure from success by the "error" field.
+''' A failed script call's answer as JSON: {"result": value, "error": message}; the page tells
+''' failure from success by the "error" field.
 ''' </summary>
 Public Class ResultOrError(Of T, TError)
     Inherits App.Interop.ResultHolder(Of T)
