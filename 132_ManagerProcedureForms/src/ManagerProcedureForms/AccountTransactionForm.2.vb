@@ -41,8 +41,7 @@ Partial Public Class AccountTransactionForm
     End Property
 
     ''' <summary>
-    ''' The claim's history row written for this transaction (as ValidateLinkedClaimChanges of
-    ''' CreditorClaims.AccountTransactionForm finds it).
+    ''' The claim's history row written for this transaction.
     ''' </summary>
     Private Function HasLinkedOutcome(row As CreditorRegistryDS.CreditorClaimHistoryRow) As Boolean
         Return Not row.Isoutcome_idNull AndAlso row.outcome_id = GetTransactionIdForLinkedClaim

@@ -586,7 +586,7 @@ Namespace ManagerProcedureForms
 
         ''' <summary>
         ''' The filters of the recipient and continue-reason lookups: the dotted parameter names in
-        ''' the cache, the hyphenated ones in a passed table (as ActionDocumentForm finds them).
+        ''' the cache, the hyphenated ones in a passed table.
         ''' </summary>
         Private NotInheritable Class RowFilters
             Public Shared ReadOnly Instance As New RowFilters()

@@ -277,7 +277,6 @@ Partial Public Class ActionEditForm
     ''' <summary>
     ''' Puts the table's rows in the order of the sort expression, in place, because the archive
     ''' grid reads the table itself; the rows keep their state, or take the table's accepted state.
-    ''' ActionDocumentForm sorts its archive the same way.
     ''' </summary>
     Friend Shared Sub SortTable(table As DataTable, sortExpression As String, acceptChanges As Boolean)
         Dim sortedRows As DataTable = table.Clone()

@@ -218,7 +218,7 @@ Partial Public Class AssemblyController
 
     ''' <summary>
     ''' The document form's completion callback: the members sent with the document become its
-    ''' meeting participants ("uchsobr"), group by group, as 140's SortParticipantGroups does.
+    ''' meeting participants ("uchsobr"), group by group.
     ''' </summary>
     Private Sub AfterFoprmClosedHandler(form As ActionEditForm)
         Dim members = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PrintMemberInfo())(_sentPrintMembersJson)

@@ -145,8 +145,6 @@ Namespace ManagerProcedureForms
 							Return StartupAction.Close
 						End If
 					Case OBVEVO.WorkContext.StatusRegistred.PureTrial, OBVEVO.WorkContext.StatusRegistred.PureTrialExpired
-						' For trial states, the database is updated only while the trial end date
-						' has not passed.
 						If WorkspaceState.MaxTrialDate >= DateTime.Now AndAlso WorkspaceState.GetStatusDB(True) = OBVEVO.Data.DB.StatusDB.UpdateNeeded AndAlso Not CheckUpdate() Then
 							Return StartupAction.Close
 						End If

@@ -428,8 +428,6 @@ Namespace ManagerProcedureForms
                         ' from reaching the base controller.
                         Me.DoNothing()
                     Case "Refresh", "StateChanged"
-                        ' Sent before a section is loaded (each section's controller handles them
-                        ' itself): the main controller has no content of its own to refresh.
                         Me.DoNothing()
                     Case "Km1CImport"
                         Me.ImportEstateFrom1C()

@@ -73,8 +73,8 @@ Namespace CreditorClaims
             ' The state must exist before the controller, whose AMAState reads View.State.
             _state = New WorkspaceState(Me)
             _controller = New MainController(Me)
-            ' The controller registers itself with WindowManager; the 140 forms (ContactEditForm,
-            ' DeptorBindingList) read the same controller from SectionNavigator.
+            ' The controller registers itself with WindowManager; ContactEditForm and DeptorBindingList
+            ' read the same controller from SectionNavigator.
             SectionNavigator.Instance.SetController(_controller)
         End Sub
 
@@ -123,7 +123,6 @@ Namespace CreditorClaims
             If Settings.Instance.AShowManagerTaskPanel Then ShowManagerTaskPanel() Else HideManagerTaskPanel()
             AddHandler _tasksTimer.Tick, AddressOf TaskScheduler.Instance.OnTasksTick
             _tasksTimer.Start()
-            ' The user's scheduled background data exchange, as a settings save starts it.
             BackgroundDataExchange.Instance.LoadUserSettings()
         End Sub
 

@@ -4,14 +4,14 @@ Imports MoveRow = GARTARO.MoveProcedure.RItoUD.Models.ManagerProcedureRow
 Namespace ManagerProcedureForms
 Partial Public Class ManagerProcedureForm
     ''' <summary>
-    ''' The new procedure's row for MoveRItoUD (132's save path): the form's values are written into
+    ''' The new procedure's row for MoveRItoUD on SaveProcedure's path: the form's values are written into
     ''' the procedure's row by FillProcedureRow, with the new procedure type, and copied over.
     ''' </summary>
     Private Function BuildMoveProcedureRow() As MoveRow
         Return ToMoveProcedureRow(FillProcedureRow(_procedureDataSet.ManagerProcedure(0)))
     End Function
 
-    ''' <summary>The same for 140's save path, which keeps its row and tabs in other fields.</summary>
+    ''' <summary>The same for SaveClick's path, which keeps its row and tabs in other fields.</summary>
     Private Function GetMoveProcedureRow() As MoveRow
         Return ToMoveProcedureRow(FillManagerProcedureRow(_managerProcedureData.ManagerProcedure(0)))
     End Function

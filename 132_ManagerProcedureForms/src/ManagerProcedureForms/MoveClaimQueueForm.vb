@@ -3,7 +3,7 @@
 ''' the queue selection control (FormSelectQueueUI): queues 1 and 2, queue 3 by part, and queue 4 by
 ''' part when fourthQueue is set. SelectedQueue and SelectedPart are in the form's numbering (a
 ''' builder's 3 and 4; the caller maps them), plus 40 when outOfRegister is set. The current queue and
-''' part start selected. Written from its callers; in the global namespace, where they name it.
+''' part start selected.
 ''' </summary>
 Public Class MoveClaimForm
     Inherits Form

@@ -26,13 +26,6 @@ Namespace ManagerProcedureForms
             Application.Run(GAppContext.Instance)
         End Sub
 
-        ''' <summary>
-        ''' What the start hands on before the login: the licence's manager matching, which
-        ''' LicenseManager2 asks LicenseManager3 for (is a manager licensed, which managers the licence
-        ''' server adds to the list), and the document library's folders in the program's own (the
-        ''' templates with their list meta-inf.xml, the temporary files), the prefix of its fields, its
-        ''' document list and its elements.
-        ''' </summary>
         Friend Sub Configure()
             LicenseManager2.MatchManager = AddressOf LicenseManager3.IsManagerNameLicensed
             LicenseManager2.FilterManagers = AddressOf LicenseManager3.UpdateManagerLicenses
@@ -43,7 +36,6 @@ Namespace ManagerProcedureForms
             End With
             OBVEVO.Reports.CS.ReportLib.DocumentFactory.TheInstance.LoadDocumentMetainfo()
             OBVEVO.Reports.Documents.TheInstance.Init()
-            ' The lookups' filters, before any lookup is opened.
             LookupFilterRegistry.RegisterFilters()
         End Sub
 

@@ -1,9 +1,7 @@
 Namespace ManagerProcedureForms
 
     ''' <summary>
-    ''' Parameter names the document editor looks for among a template's parameters. The transfer
-    ''' parameter is the one 140's copy of the editor finds by the dataname "DeadLine" for the same
-    ''' statistic (488).
+    ''' Parameter names the document editor looks for among a template's parameters.
     ''' </summary>
     Friend NotInheritable Class T5
 

@@ -3,8 +3,7 @@ Imports OBVEVO.Data
 Namespace OBVEVO.WebForms.Interfaces
 
     ''' <summary>
-    ''' The procedure card as its property pages see it (ManagerProcedureForm implements it in both
-    ''' trees): the members its Implements clauses name.
+    ''' The procedure card (ManagerProcedureForm) as its property pages see it.
     ''' </summary>
     Public Interface IManagerProcedurePropsExternal
         ReadOnly Property ManProcId As Guid
