@@ -182,7 +182,11 @@ Partial Public Class ItemEditForm
                 row.type6 = comboType6Types.SelectedIndex
                 ' Bank money keeps the debtor account it lies on (MatchesItemBank finds it again).
                 Dim account As ClaimRecord = TryCast(lstAccount.SelectedItem, ClaimRecord)
-                If comboType6Types.SelectedIndex = 1 AndAlso account IsNot Nothing AndAlso account.DebtorAccount IsNot Nothing Then row.bank = account.DebtorAccount.deptor_account_id Else row.SetbankNull()
+                If comboType6Types.SelectedIndex = 1 AndAlso account IsNot Nothing AndAlso account.DebtorAccount IsNot Nothing Then
+                    row.bank = account.DebtorAccount.deptor_account_id
+                Else
+                    row.SetbankNull()
+                End If
                 row.json = Newtonsoft.Json.JsonConvert.SerializeObject(BuildAccountItem())
             End If
         Else
@@ -208,7 +212,11 @@ Partial Public Class ItemEditForm
             DBCommon.SetDbValue(row, "write_off_date", If(IsDate(mtbWriteOffDate.Text), mtbWriteOffDate.Text, Nothing), DBCommon.DBTypeEnum.Date)
             row.is_available = cbIsAvailable.Checked
             row.at_balance = cbAtBalance.Checked
-            If cbItemDeposit.Checked AndAlso cmbClaim.SelectedItem IsNot Nothing Then row.claim_id = DirectCast(cmbClaim.SelectedItem, DataUtils.CreditorClaimComboItem).ClaimID Else row.Setclaim_idNull()
+            If cbItemDeposit.Checked AndAlso cmbClaim.SelectedItem IsNot Nothing Then
+                row.claim_id = DirectCast(cmbClaim.SelectedItem, DataUtils.CreditorClaimComboItem).ClaimID
+            Else
+                row.Setclaim_idNull()
+            End If
             If cmbAssestTag.SelectedItem IsNot Nothing Then row.tag = CShort(DirectCast(cmbAssestTag.SelectedItem, AssetsTagItem).Value)
             If panelRealEstate.Enabled Then
                 _realEstateInfo.Address = txtAddressObject.Text
@@ -234,7 +242,11 @@ Partial Public Class ItemEditForm
             row.recepient_pro = exposure.Круг_лиц_с_доступом.ToSelectedPro
             row.recepient_pro_json = serializer.Serialize(exposure.Круг_лиц_с_доступом.SelectedPro)
             Dim regionCode As Short = SelectedRegionCode()
-            If regionCode >= 0 Then row.region_code = regionCode.ToString() Else row.Setregion_codeNull()
+            If regionCode >= 0 Then
+                row.region_code = regionCode.ToString()
+            Else
+                row.Setregion_codeNull()
+            End If
         End If
         row.has_pinned_file = lstAttachedFiles.Items.Count > 0
 
