@@ -29,7 +29,7 @@ Partial Public Class MainController
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.DoElrolorActPersonSubsidiaryMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+        Elrolor.DoElrolorActPersonSubsidiaryMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		' The statistic is recorded only after the Elrolor call returns.
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
@@ -39,7 +39,7 @@ Partial Public Class MainController
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.SatisfactionApplications(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+        Elrolor.SatisfactionApplications(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
@@ -48,7 +48,7 @@ Partial Public Class MainController
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.DoElrolorCreditorChoiceRightSubsidiaryMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+        Elrolor.DoElrolorCreditorChoiceRightSubsidiaryMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
@@ -72,7 +72,7 @@ Partial Public Class MainController
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.DoElrolorCompletionOfProceduresMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+        Elrolor.DoElrolorCompletionOfProceduresMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
@@ -81,7 +81,7 @@ Partial Public Class MainController
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.DoEfrsbOnTerminationOfProceedings(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+        Elrolor.DoEfrsbOnTerminationOfProceedings(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
@@ -90,7 +90,7 @@ Partial Public Class MainController
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.NoticeOfCollectionFromArbitrationManager(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+        Elrolor.NoticeOfCollectionFromArbitrationManager(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
@@ -99,7 +99,7 @@ Partial Public Class MainController
             Alert.Warning(Nothing, PermissionChecker.NotEnoughEmplAccessLevel())
             Exit Sub
         End If
-		Elrolor.ServiceIllegalArbitrationManagerActions(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
+        Elrolor.ServiceIllegalArbitrationManagerActions(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID, AMAState.MainForm)
 		DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
 	End Sub
 
@@ -119,11 +119,11 @@ Partial Public Class MainController
 
 			Case FormCustomDialog.CustomDialogResults.Button1
 
-				Elrolor.DoEfrsbLiberationOrDismissalAuMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID,
+                Elrolor.DoEfrsbLiberationOrDismissalAuMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID,
 					AMAState.MainForm, True)
 			Case FormCustomDialog.CustomDialogResults.Button2
 
-				Elrolor.DoEfrsbLiberationOrDismissalAuMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID,
+                Elrolor.DoEfrsbLiberationOrDismissalAuMessage(CreditorClaims.WorkspaceState.CurrentManagerId, AMAState.ProcedureID, AMAState.DebtorID,
 					AMAState.MainForm, False)
 			' Any other result, such as closing the dialog, leaves without sending a message or a
 			' statistic.
