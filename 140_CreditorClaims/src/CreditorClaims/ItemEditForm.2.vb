@@ -169,7 +169,7 @@ Partial Public Class ItemEditForm
     ''' клонированный объект создаётся, существующий обновляется, затем сохраняются изменения
     ''' во вложенных файлах (файлы нового объекта переносятся в его папку).
     ''' </summary>
-    Private Sub SaveItemData() 'DoFillRow
+    Private Sub SaveItemData()
         Dim row As ItemListDS.ItemListRow = ItemListRow
         row.group_id = GroupIds(comboGroups.SelectedIndex)
         DBCommon.SetDbValue(row, "item_number", txtItemNumber.Text, DBCommon.DBTypeEnum.Integer)
@@ -182,7 +182,11 @@ Partial Public Class ItemEditForm
                 row.type6 = comboType6Types.SelectedIndex
                 ' Bank money keeps the debtor account it lies on (MatchesItemBank finds it again).
                 Dim account As ClaimRecord = TryCast(lstAccount.SelectedItem, ClaimRecord)
-                If comboType6Types.SelectedIndex = 1 AndAlso account IsNot Nothing AndAlso account.DebtorAccount IsNot Nothing Then row.bank = account.DebtorAccount.deptor_account_id Else row.SetbankNull()
+                If comboType6Types.SelectedIndex = 1 AndAlso account IsNot Nothing AndAlso account.DebtorAccount IsNot Nothing Then
+                    row.bank = account.DebtorAccount.deptor_account_id
+                Else
+                    row.SetbankNull()
+                End If
                 row.json = Newtonsoft.Json.JsonConvert.SerializeObject(BuildAccountItem())
             End If
         Else
@@ -208,7 +212,11 @@ Partial Public Class ItemEditForm
             DBCommon.SetDbValue(row, "write_off_date", If(IsDate(mtbWriteOffDate.Text), mtbWriteOffDate.Text, Nothing), DBCommon.DBTypeEnum.Date)
             row.is_available = cbIsAvailable.Checked
             row.at_balance = cbAtBalance.Checked
-            If cbItemDeposit.Checked AndAlso cmbClaim.SelectedItem IsNot Nothing Then row.claim_id = DirectCast(cmbClaim.SelectedItem, DataUtils.CreditorClaimComboItem).ClaimID Else row.Setclaim_idNull()
+            If cbItemDeposit.Checked AndAlso cmbClaim.SelectedItem IsNot Nothing Then
+                row.claim_id = DirectCast(cmbClaim.SelectedItem, DataUtils.CreditorClaimComboItem).ClaimID
+            Else
+                row.Setclaim_idNull()
+            End If
             If cmbAssestTag.SelectedItem IsNot Nothing Then row.tag = CShort(DirectCast(cmbAssestTag.SelectedItem, AssetsTagItem).Value)
             If panelRealEstate.Enabled Then
                 _realEstateInfo.Address = txtAddressObject.Text
@@ -224,7 +232,6 @@ Partial Public Class ItemEditForm
                 row.json = Newtonsoft.Json.JsonConvert.SerializeObject(_realEstateInfo)
             End If
 
-            ' The exposure tab: category, stage, classification and recipients as LoadItemData(row) reads them.
             Dim exposure As New gartaro.datamart.Данные_вкладки_экспозиция_объекта_КМ
             biddingPreparationPage.DataSave(exposure)
             Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer()
@@ -235,7 +242,11 @@ Partial Public Class ItemEditForm
             row.recepient_pro = exposure.Круг_лиц_с_доступом.ToSelectedPro
             row.recepient_pro_json = serializer.Serialize(exposure.Круг_лиц_с_доступом.SelectedPro)
             Dim regionCode As Short = SelectedRegionCode()
-            If regionCode >= 0 Then row.region_code = regionCode.ToString() Else row.Setregion_codeNull()
+            If regionCode >= 0 Then
+                row.region_code = regionCode.ToString()
+            Else
+                row.Setregion_codeNull()
+            End If
         End If
         row.has_pinned_file = lstAttachedFiles.Items.Count > 0
 
