@@ -58,8 +58,8 @@ Namespace BO
         <CodeAndDescription("Член комитета кредиторов", "Член комитета кредиторов")>
         CM_Member = 11
         ''' <summary>
-        ''' The participation states 140's RepresentativeForm offers (the first three, with the text its list shows, read
-        ''' from their names) and switches on; no other file names them.
+        ''' The participation states 140's RepresentativeForm offers (the first three, with the text its list shows)
+        ''' and switches on.
         ''' </summary>
         <CodeAndDescription("Участвует", "Участвует")>
         Uchastvuet = 12

@@ -1,6 +1,6 @@
 Namespace BO.FA
 
-    ' apph10: the period copy of the financial analysis form (PeriodCopyForm).
+    ' The period copy of the financial analysis form (PeriodCopyForm).
     Partial Public NotInheritable Class FinanalizDataBO
 
         ''' <summary>

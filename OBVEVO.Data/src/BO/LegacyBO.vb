@@ -14,8 +14,8 @@ Namespace BO
 
         ''' <summary>
         ''' The computers connected to the database (key) with their number of connections
-        ''' (value). PostgreSQL reports its sessions on the database; an Access file's user list
-        ''' is read through the Jet engine, which is not on this machine, so it gives none.
+        ''' (value). PostgreSQL reports its sessions on the database; an Access file gives none (its
+        ''' user list needs the Jet engine).
         ''' </summary>
         Public Shared Function GetActiveUserList() As SortedList
             Dim result As New SortedList()
@@ -36,8 +36,8 @@ Namespace BO
         End Function
 
         ''' <summary>
-        ''' The space (MB) compacting the Access file would free; the Jet engine that measures it is
-        ''' not on this machine.
+        ''' The space (MB) compacting the Access file would free; measuring it needs the Jet engine,
+        ''' so this throws NotSupportedException.
         ''' </summary>
         Public Shared Function GetReclaimedSpaceAmount() As Double
             Throw New NotSupportedException("Сжатие базы данных MS Access выполняется ядром Jet, которого нет на этом компьютере.")

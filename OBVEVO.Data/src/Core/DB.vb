@@ -218,8 +218,7 @@ Public Module DB
     End Function
 
     ''' <summary>
-    ''' The Jet connection string of the program's encrypted .mdb. The file's password is not part
-    ''' of the sources; an empty one is sent.
+    ''' The Jet connection string of the program's encrypted .mdb, sent with an empty password.
     ''' </summary>
     Private Function GetMSAccessConnectionString(ByVal dbPath As String, ByVal compactMode As Boolean) As String
         Dim result As New Text.StringBuilder("Provider=Microsoft.Jet.OLEDB.4.0;")

@@ -3,7 +3,7 @@ Partial Module DBCommon
 
     ''' <summary>
     ''' The two arguments AssemblyAdapter hands CreditorClaimBO.GetList to read the claims the meeting's
-    ''' votes are weighed on (3 and 4, as 059's copy of the adapter passes them).
+    ''' votes are weighed on (3 and 4).
     ''' </summary>
     Public Enum RegistryStatusType
         Включен = 3

@@ -2,7 +2,7 @@ Partial Module DBCommon
 
     ''' <summary>
     ''' The document kinds the claim form offers for a claim's ground (CreditorClaimForm adds
-    ''' "Трудовой договор" itself in its wage modes): the kinds its own code names.
+    ''' "Трудовой договор" itself in its wage modes).
     ''' </summary>
     Public ReadOnly Property ClaimDocumentTypes As Object()
         Get

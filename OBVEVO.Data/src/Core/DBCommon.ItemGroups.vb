@@ -224,7 +224,7 @@ Partial Module DBCommon
         Dwelling = 108
         ProductionFacility = 109
         House = 110
-        ' r3a: the estate sections the procedure export (104 ExportProcedureController.ExportKM) writes apart
+        ' The estate sections the procedure export (104 ExportProcedureController.ExportKM) writes apart
         ' from the estate's items; no system row stands for them in the schema, and their ids (from the
         ' value) collide with no EnumGuid.
         [Property] = 111
@@ -242,7 +242,7 @@ Partial Module DBCommon
         OtherMovableAndImmovableProperty = 123
         TheDebtor = 124
         CreditRegistryOfRequestsCreditor = 125
-        ' r3e: the groups the external management plan (100 VUGenerator) lists the debtor's
+        ' The groups the external management plan (100 VUGenerator) lists the debtor's
         ' premises and land under, and leaves out of the property summary (hidden property for sale,
         ' the analysis' own group, optional documents and items); no system row stands for them in
         ' the schema, and their ids (from the value) collide with no EnumGuid.
@@ -258,7 +258,7 @@ Partial Module DBCommon
         PropertyForAnaliz = 150
         OptDocs = 151
         OptItems = 152
-        ' r4f: the groups the EFRSB final report (032 ReportGeneration) values at the residual sum beside
+        ' The groups the EFRSB final report (032 ReportGeneration) values at the residual sum beside
         ' Current, and at the assessed value falling back to the residual; no system row stands for them in
         ' the schema, and their ids (from the value) collide with no EnumGuid.
         Non_Current = 153

@@ -1,7 +1,6 @@
 ''' <summary>
-''' Ids of document templates (rows of the Document table) that the code opens by name. The
-''' templates themselves are not part of the sources; each enum keeps its own block of ids so
-''' that no two templates share one.
+''' Ids of document templates (rows of the Document table) that the code opens by name. Each
+''' enum keeps its own block of ids so that no two templates share one.
 ''' </summary>
 Partial Module DBCommon
 

@@ -1,7 +1,7 @@
 Imports System.Data.Common
 
 ''' <summary>
-''' What the hand-written TableAdapters share: each reads one typed table with its select
+''' What the TableAdapters share: each reads one typed table with its select
 ''' (the table's own columns plus the names it takes from other tables) on DB.g_Connection, or on
 ''' the connection of the transaction it is given, and writes a table's added, changed and
 ''' deleted rows back to its database table by the key columns. Values always travel as

@@ -1,8 +1,8 @@
 Imports OBVEVO.Common.CS.DataMap
 
 ' The status codes of an analytics request (AnalyticsQuery.status) that the request grids show as
-' icons. No part holds them; written from their callers (RequestGridBase, StatusIconCellViewer,
-' TheSearchRequestViewer): 1 - ready, 2 - still in the queue, 3 - nothing found.
+' icons (RequestGridBase, StatusIconCellViewer, TheSearchRequestViewer): 1 - ready, 2 - still in
+' the queue, 3 - nothing found.
 
 ''' <summary>
 ''' Состояние запроса к аналитике.

@@ -195,7 +195,6 @@ Public NotInheritable Class RegistryFacade
         Dim ds As New CreditorRegistryDS()
         CreditorClaimBO.GetListByQueue(args.ManProcId, queue, part, [date], ds, excludeArchive)
         Dim list As List(Of CreditorClaimRow) = ds.CreditorClaim.OrderBy(Function(c) If(c.Is_creditor_noNull(), String.Empty, c._creditor_no)).ThenBy(Function(c) If(c.Isnumber_lineNull(), 0, c.number_line)).ToList()
-        ' A link to the next version of a claim that is not in the list is cleared.
         For Each claim As CreditorClaimRow In list
             If Not claim.Isnext_idNull() Then
                 Dim nextId As Guid = claim.next_id

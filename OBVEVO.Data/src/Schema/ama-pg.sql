@@ -113,8 +113,8 @@ CREATE TABLE UserList (
 );
 
 -- ===== DataSets and TableAdapters =====================================================
--- The tables behind the typed DataSets (DataSets/<family>/*.xsd), one section per family: the
--- columns the DataSets' callers use, in plain types (uuid for Guid columns). The names a Fill
+-- The tables behind the typed DataSets (DataSets/<family>/*.xsd), one section per family, in
+-- plain types (uuid for Guid columns). The names a Fill
 -- takes from other tables (p_name, ContactTypeName …) and the columns starting with "_" that
 -- the code computes are not columns of the tables. Tables an earlier section creates get the
 -- missing columns; ContactType gets the kind flags of its rows.
@@ -1619,22 +1619,11 @@ CREATE TABLE Report (
 -- Commitment stands above: its further columns.
 ALTER TABLE Commitment ADD COLUMN IF NOT EXISTS name varchar(255);
 
--- A claim; a changed claim is a new row (prev_id/next_id, root_id = the first row's claim_id).
-
--- Payments on a claim; outcome_id is the money transaction that paid it.
-
 -- Money transactions of the procedure, as far as the claim payments read them.
 -- AccountTransaction stands above: its further columns.
 ALTER TABLE AccountTransaction ADD COLUMN IF NOT EXISTS manproc_id uuid;
 
--- Creditors' representatives at meetings.
-
--- ===== Estate: item groups and items (personal property of a debtor-citizen: is_personal rows) =====
-
-
--- Items pledged for claims.
-
--- ===== BO part A: managers, users, procedures =================================================
+-- ===== BOs: managers, users, procedures =================================================
 -- When the user last switched to a procedure (ManagerProcedureBO.UpdateAMAProcedureSwitchDate;
 -- the closing of long-unused procedures reads it).
 ALTER TABLE ManagerProcedure ADD COLUMN gartaro_procedure_switch_date timestamp;
@@ -1667,7 +1656,8 @@ ALTER TABLE Logs ADD COLUMN record_id uuid;
 ALTER TABLE Logs ADD COLUMN document_id uuid;
 ALTER TABLE Logs ADD COLUMN file_path text;
 
--- ===== BO part C: correspondence, accounts, budgets =====================================-- Agreements, orders and other documents are MailOther rows (document_type 3, 4, 5:
+-- ===== BOs: correspondence, accounts, budgets =====================================
+-- Agreements, orders and other documents are MailOther rows (document_type 3, 4, 5:
 -- DBCommon.MailTypeEnum); the MailAgreement and MailOrder DataSets read them from there.
 ALTER TABLE MailOther ADD COLUMN IF NOT EXISTS has_pinned_file boolean;
 -- Who made a register of outgoing mail (AccessInspector.SetRowAuthor).
@@ -1680,7 +1670,7 @@ ALTER TABLE Budget ADD COLUMN IF NOT EXISTS manproc_id uuid;
 ALTER TABLE BudgetItem ADD COLUMN IF NOT EXISTS budgetitem_id uuid PRIMARY KEY;
 ALTER TABLE BudgetItemType ADD COLUMN IF NOT EXISTS itemtype_id uuid PRIMARY KEY;
 
--- ===== BO part C: meetings, documents, court acts =============================================
+-- ===== BOs: meetings, documents, court acts =============================================
 -- The groups of documents by their id (10, 13 creditors' meetings, 14, 15 meetings on
 -- buildings, 16 workers', 17 committee; "Бланки" and "Шапки" hold blanks and headers).
 ALTER TABLE DocumentGroup ADD COLUMN IF NOT EXISTS documentgroup_id uuid PRIMARY KEY;
@@ -1834,7 +1824,7 @@ ALTER TABLE DataExchange ADD COLUMN IF NOT EXISTS control_person_task_id text;
 ALTER TABLE DataExchange ADD COLUMN IF NOT EXISTS control_person_data_hash text;
 ALTER TABLE DataExchange ADD COLUMN IF NOT EXISTS control_person_load_date timestamp;
 
--- ===== BO part B: creditors' registry, contacts, debtors and their lists =====
+-- ===== BOs: creditors' registry, contacts, debtors and their lists =====
 -- A debtor whose case is closed (DeptorBO.Close, DeptorBO.GetOpened).
 ALTER TABLE Deptor ADD COLUMN closed boolean NOT NULL DEFAULT false;
 -- A debtor's debt shown on the data mart for the bidding (DeptorDebtsBO.UpdateAtDMForBiddingByItemId).
@@ -1850,22 +1840,17 @@ CREATE TABLE PacketRequestSettings (
     calendar_days smallint NOT NULL DEFAULT 0
 );
 
--- ===== Access functions in given SQL ============================================================
+-- ===== Access functions the program's SQL calls ============================================================
 -- IIf(condition, a, b) of the Access dialect, as the packet-request debtor query (PacketRequestDAO) writes it.
 CREATE FUNCTION iif(condition boolean, if_true anyelement, if_false anyelement) RETURNS anyelement
     LANGUAGE sql IMMUTABLE AS $$ SELECT CASE WHEN condition THEN if_true ELSE if_false END $$;
 
-
-
--- ===== BO part B: creditors' registry, contacts, debtors and their lists =====
--- A debtor whose case is closed (DeptorBO.Close, DeptorBO.GetOpened).
--- A debtor's debt shown on the data mart for the bidding (DeptorDebtsBO.UpdateAtDMForBiddingByItemId).
--- The key of a debtor's property row (DeptorsPropertyBO.GetByID/Delete).
+-- ===== BOs: workers =====
 -- A worker's SNILS (032's WorkerDAO writes it beside WorkerBO's rows).
 ALTER TABLE Worker ADD COLUMN snils text;
 
 
--- ===== BO part B (2): filters saved per user ======================================================
+-- ===== Filters saved per user ======================================================
 -- The lists' filters a user saved (FilterStorageBO: GARTARO.Filters UserFilter, zipped).
 CREATE TABLE FilterStorage (
     user_id uuid PRIMARY KEY,
@@ -1879,7 +1864,6 @@ ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_firstname text;
 ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_middlename text;
 -- The date the program closed a procedure (032's deleted-procedures list beside gartaro_procedure_switch_date)
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS gartaro_procedure_close_date timestamp;
--- 059
 -- Creditor meetings (OBVEVO.Model.Assembly, JsonDBFactory): a claim's change waiting for the
 -- building creditors' meeting (has_update), a registry left out of the meeting's vote count
 -- (to_calculation), and the claim and joint-vote ids that the creditor lists compare as ids.
@@ -1889,7 +1873,6 @@ ALTER TABLE CreditorClaim ALTER COLUMN claim_guid TYPE uuid USING claim_guid::uu
 ALTER TABLE CreditorClaim ALTER COLUMN votcommon_guid TYPE uuid USING votcommon_guid::uuid;
 
 
--- 026
 -- An estate item's category and stage of bidding are numbers (GARTARO.Domain BiddingItemCategories,
 -- BiddingItemStages) and to whom the data mart shows it are flags, as the exposure
 -- (ProcedureExposureSource), the item form and the data-mart sender read them.
@@ -1902,11 +1885,9 @@ ALTER TABLE Messages ADD COLUMN IF NOT EXISTS type smallint;
 ALTER TABLE Messages ADD COLUMN IF NOT EXISTS object_date timestamp;
 ALTER TABLE Messages ADD COLUMN IF NOT EXISTS reference_id text;
 
--- 026 dt
 -- A loaded EFRSB message the data exchange has made its planning task from (ElrolorAppointmentsBO).
 ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS is_processed boolean NOT NULL DEFAULT false;
 
--- major banks
 -- The registry's list of the major banks, kept by 032's MajorBankBO (MajorBankTableAdapter).
 CREATE TABLE MajorBank (
     major_bank_id integer PRIMARY KEY,
@@ -1922,7 +1903,6 @@ CREATE TABLE MajorBank (
     bik text
 );
 
--- a032
 -- A debtor's supervisory-authority contact, one per contact type (032 RegulationContactsBO through
 -- RegulationContactRepository): the authority's name, address, region, its id at the contact service and INN,
 -- and whether the manager allows sending it on.
@@ -1939,16 +1919,14 @@ CREATE TABLE RegulationContact (
     inn text
 );
 
--- jobs099
 -- The creditors of the claims registry, as the registry SQL joins them (Creditor C ON C.contact_id =
 -- CR.contact_id; C.name, C.shortname, C.inn, C.ogrn): the contacts, named as the contact book names them.
 CREATE VIEW Creditor AS
     SELECT contact_id, concat_ws(' ', lastname, firstname, middlename)::varchar(255) AS name, shortname, inn, ogrn FROM Contact;
 -- The financial analysis conclusions of a procedure, one JSON text (032's FA Storage).
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS finanaliz_results text;
--- mrd032: the list of documents attached to the manager's report (legal entities; JSON list written by its form, read by the report).
+-- The list of documents attached to the manager's report (legal entities; JSON list written by its form, read by the report).
 ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS attached_report_docs text;
--- ds6
 -- Project groups and the users' roles in them (032 ProjectGroupDao, RoleDao, ProjectGroupUserRoleDao): a new group's
 -- id is read back with lastval(); the roles' ids are their access levels (096 CommandUserRole: 1 superuser ... 5 no access).
 CREATE TABLE ProjectGroup (
@@ -1969,7 +1947,7 @@ ALTER TABLE UserList ALTER COLUMN notify_about_task TYPE boolean USING notify_ab
 -- The courts' register revision and case-number prefix, kept on their Contact rows (032 CourtContactDao).
 ALTER TABLE Contact ADD COLUMN IF NOT EXISTS revision bigint;
 ALTER TABLE Contact ADD COLUMN IF NOT EXISTS number_prefix varchar(255);
--- The journal's key, author, record and table columns carry the names the given SQL writes (069 ActionLogDAO,
+-- The journal's key, author, record and table columns carry the names the code's SQL writes (069 ActionLogDAO,
 -- 032 BankStatementDao and CreditorDataAccess).
 ALTER TABLE Logs RENAME COLUMN log_id TO logs_id;
 ALTER TABLE Logs RENAME COLUMN user_id TO author;
@@ -1980,12 +1958,10 @@ ALTER TABLE Logs RENAME COLUMN record_id TO id_record;
 INSERT INTO ProjectGroup (project_group_id, title) VALUES (1, 'Общая рабочая группа');
 SELECT setval(pg_get_serial_sequence('projectgroup', 'project_group_id'), 1);
 
--- appg2
 -- A mail register's kind of shipment is the number of its category (simple, ordered, first-class
 -- letter, simple or ordered parcel), as the register forms write and read it.
 ALTER TABLE MailRegistry ALTER COLUMN mail_type TYPE smallint USING NULLIF(mail_type, '')::smallint;
 
--- c032b
 -- The mass register's rows (032 MassiveRegisterDAO/BO): an item of a procedure with its date and appointment;
 -- the type is written empty.
 CREATE TABLE MassRegister (
@@ -1997,7 +1973,6 @@ CREATE TABLE MassRegister (
     item_id uuid
 );
 
--- apph6
 -- An account category has its own name in the expense list (name_outcome), beside the income name.
 ALTER TABLE AccountCategory ADD COLUMN IF NOT EXISTS name_outcome text;
 -- A procedure's deposit actions are finished, as the deposit form's check box sets it beside info_about_deposit.
@@ -2005,10 +1980,10 @@ ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS is_deposit_actions_finishe
 -- The manager's photo is stored as image bytes (JPEG), as the manager's form writes it and the main window reads it.
 ALTER TABLE Manager ALTER COLUMN foto_image TYPE bytea USING foto_image::bytea;
 
--- r3g: the previous repayment record a repayment follows (032 CreditorClaimHistoryMapper, BuildingMassRepaymentBO)
+-- The previous repayment record a repayment follows (032 CreditorClaimHistoryMapper, BuildingMassRepaymentBO)
 ALTER TABLE CreditorClaimHistory ADD COLUMN IF NOT EXISTS prev_id uuid;
 
--- r4x: the procedure import (104 ImportProcedureController) links imported registry rows and pledges in order
+-- The procedure import (104 ImportProcedureController) links imported registry rows and pledges in order
 -- (prev_id, next_id), sets the importing user as author of accounts and item groups, and gives a debtor's
 -- account a new sync_id.
 ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS prev_id uuid;
@@ -2019,7 +1994,7 @@ ALTER TABLE Account ADD COLUMN IF NOT EXISTS author uuid;
 ALTER TABLE ItemGroup ADD COLUMN IF NOT EXISTS author uuid;
 ALTER TABLE DeptorAccount ADD COLUMN IF NOT EXISTS sync_id uuid;
 
--- i26: columns the code reads and writes under these names. The move of an estate sale into a deceased's-estate
+-- Columns the code reads and writes under these names. The move of an estate sale into a deceased's-estate
 -- procedure (004 MoveRItoUD) copies them server-side: outgoing mail's parent letter, contact and document texts and
 -- delivery, reply and reminder dates (as 001's MailOut updates bind them), incoming mail's contact and document texts
 -- and receive date, a registry creditor's bank personal account, a meeting's address and note, a representative's
