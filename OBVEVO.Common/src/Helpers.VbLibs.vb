@@ -1,5 +1,3 @@
-' Members of OBVEVO.Common that its callers in 086, 003, 132 and 140 use and no part holds
-' (ImageHelper, WeakReferences, WinAPI), written from those callers.
 Imports System.Runtime.InteropServices
 
 ''' <summary>

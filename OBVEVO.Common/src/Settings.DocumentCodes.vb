@@ -1,7 +1,6 @@
 ''' <summary>
 ''' Codes of the document templates the financial-analysis generators are built from (a template's code is its number as a Guid, see
-''' Util.ConvertLongToGuid). The sources give no numbers for these templates: the ones here collide
-''' with no other template code.
+''' Util.ConvertLongToGuid); the numbers collide with no other template code.
 ''' </summary>
 Partial Public Class Settings
 
