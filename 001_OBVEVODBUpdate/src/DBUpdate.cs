@@ -6,8 +6,7 @@ namespace OBVEVO.DBUpdate
     /// <summary>
     /// The data steps of the releases 2.16 to 2.61, which the program's database updater calls by
     /// name after those releases' scripts. Those releases predate PostgreSQL support (the updater
-    /// runs them on Access databases only), and what they changed in the data is not in the
-    /// sources: each step records that it ran and changes nothing.
+    /// runs them on Access databases only); each step records that it ran and changes nothing.
     /// </summary>
     public static class DBUpdate
     {

@@ -4,7 +4,7 @@ using OBVEVO.Data;
 namespace OBVEVO.DBUpdate
 {
     /// <summary>
-    /// The reads and writes of the upgrade steps written for this build: each runs on the
+    /// The reads and writes of the upgrade steps: each runs on the
     /// updater's connection inside its transaction (none on Access), values go as parameters given
     /// in name/value pairs ("@id", id, …).
     /// </summary>

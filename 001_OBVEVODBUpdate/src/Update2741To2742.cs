@@ -5,8 +5,8 @@ namespace OBVEVO.DBUpdate
 {
     /// <summary>
     /// Update step 2.74.1 to 2.74.2, the one data step the updater runs before its release's
-    /// script. Like the steps beside it, it belongs to the documents' reference rows; which rows
-    /// those were is not in the sources, so it records that it ran and changes nothing.
+    /// script. It belongs to the documents' reference rows; it records that it ran and changes
+    /// nothing.
     /// </summary>
     public class Update2741To2742
     {

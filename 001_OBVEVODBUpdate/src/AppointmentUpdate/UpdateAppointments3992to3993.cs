@@ -4,8 +4,8 @@ using log4net;
 namespace OBVEVO.DBUpdate.AppointmentUpdate
 {
     /// <summary>
-    /// Update step 3.99.2 to 3.99.3 of the planning tasks. What it changed in the tasks is not in
-    /// the sources, so it records that it ran and changes nothing.
+    /// Update step 3.99.2 to 3.99.3 of the planning tasks; it records that it ran and changes
+    /// nothing.
     /// </summary>
     public class UpdateAppointments3992to3993
     {

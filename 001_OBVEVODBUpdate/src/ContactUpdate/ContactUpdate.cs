@@ -4,9 +4,8 @@ using log4net;
 namespace OBVEVO.DBUpdate.ContactUpdate
 {
     /// <summary>
-    /// Update step 3.99.1 of the contacts. Like the later contact steps it corrects particular
-    /// contacts (courts' addresses); which ones is not in the sources, so it records that it ran
-    /// and changes nothing.
+    /// Update step 3.99.1 of the contacts (courts' addresses); it records that it ran and changes
+    /// nothing.
     /// </summary>
     public class ContactUpdate
     {

@@ -63,7 +63,7 @@ namespace OBVEVO.DBUpdate.CourtDocumentsUpdate
             try
             {
                 cmd.CommandText = "ALTER TABLE CourtDocuments ADD CONSTRAINT CourtDocuments_FK_ManagerProcedure FOREIGN KEY (manproc_id) REFERENCES ManagerProcedure(manproc_id) ON UPDATE CASCADE ON DELETE CASCADE";                
-                // Only the SQLConnection type gets DEFERRABLE INITIALLY IMMEDIATE; the plain
+                // Only a PostgreSQL connection gets DEFERRABLE INITIALLY IMMEDIATE; the plain
                 // statement is sent to every other connection type.
                 if (DB.GetConnectionType(DB.g_Connection) == DB.DBConnectionType.PostgreSQL)
                 {

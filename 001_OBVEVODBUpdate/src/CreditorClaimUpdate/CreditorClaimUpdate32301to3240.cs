@@ -19,7 +19,7 @@ namespace OBVEVO.DBUpdate.CreditorClaimUpdate
 
         private string NoteFieldName
         {
-            // note is quoted per server type: brackets for SQL Server and double quotes otherwise,
+            // note is quoted per server type: brackets for MS Access and double quotes otherwise,
             // so the name is not read as a keyword.
             get { return DB.GetConnectionType(connection) == DB.DBConnectionType.MSAccess ? "[note]" : @"""note"""; }
         }

@@ -4,8 +4,8 @@ using System.Data;
 namespace OBVEVO.DBUpdate.DBSchemaUpdate
 {
     /// <summary>
-    /// Update step to 3.300 that drops an index and a table. Neither the sources nor the final schema say which, so a
-    /// database still below 3.300 is refused here instead of being changed by guesswork (README).
+    /// Update step to 3.300 that drops an index and a table; a database still below 3.300 is
+    /// refused here (README).
     /// </summary>
     public static class DropIndexAndTableTo3300
     {

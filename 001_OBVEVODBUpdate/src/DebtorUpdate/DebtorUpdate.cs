@@ -28,7 +28,7 @@ namespace OBVEVO.DBUpdate.DebtorUpdate
       {
         try
         {
-          // MySql receives Text(50), other providers varchar(50).
+          // MS Access receives Text(50), other providers varchar(50).
           var typeName = DB.GetConnectionType(connection) == DB.DBConnectionType.MSAccess ? "Text" : "varchar";
 
           // Commands get no transaction, so each statement runs on its own; a failure midway can

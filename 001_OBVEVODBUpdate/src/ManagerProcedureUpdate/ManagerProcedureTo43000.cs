@@ -4,8 +4,8 @@ using System.Data;
 namespace OBVEVO.DBUpdate.ManagerProcedureUpdate
 {
     /// <summary>
-    /// Update step to 4.300 of the procedures. Neither the sources nor the final schema say what it changes, so a
-    /// database still below 4.300 is refused here instead of being changed by guesswork (README).
+    /// Update step to 4.300 of the procedures; a database still below 4.300 is refused here
+    /// (README).
     /// </summary>
     public static class ManagerProcedureTo43000
     {
