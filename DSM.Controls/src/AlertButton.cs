@@ -1,5 +1,3 @@
-// DSM.Controls: the signature tool's own control library, missing from the sources; written from
-// its callers (133 MainViewModel.Success: a message button with its own action).
 using System;
 using System.Windows.Controls;
 

@@ -1,5 +1,3 @@
-// DSM.Controls: the signature tool's own control library, missing from the sources; written from
-// its callers (133 MainWindow: a search field whose drop-down the window closes on a click).
 using System.Windows.Controls;
 
 namespace DSM.Controls

@@ -1,5 +1,3 @@
-// DSM.Controls: the signature tool's own control library, missing from the sources; written from
-// its callers (133 App, MainWindow, MainViewModel: alerts, errors, a message with own buttons).
 using System;
 using System.Collections.Generic;
 using System.Windows;
