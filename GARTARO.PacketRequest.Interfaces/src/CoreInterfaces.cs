@@ -18,7 +18,7 @@ namespace GARTARO.PacketRequest.Core.Interfaces
     /// <summary>
     /// What the request controllers need from the program: the current procedure, dialogs, documents,
     /// outgoing mail and statistics. The program's PacketRequestBridge (132) and PacketRequestHost (140)
-    /// implement it; the signatures are theirs.
+    /// implement it.
     /// </summary>
     public interface IPacketRequestBridge
     {
