@@ -92,7 +92,11 @@ namespace GARTARO.FileStore.Forms
                 // Deserializing inside the task means bad JSON reaches the page as fail rather
                 // than throwing to the caller.
                 var documentToDelete = JsonConvert.DeserializeObject<DocumentScan>(documentJson);
-                return _controller.DeleteDocument(documentToDelete);
+                // The page holds the paths as the tab listed them, as file URLs, and reads the answer as JSON.
+                PathToWebConverter.ConvertURLToPath(documentToDelete);
+                var documents = _controller.DeleteDocument(documentToDelete);
+                PathToWebConverter.ConvertPathToURL(documents);
+                return documents is null ? null : JsonConvert.SerializeObject(documents);
             })
                 .ContinueWith(t => SendResponseToBrowser(taskId, t, "Произошла ошибка при удалении документа."));
 

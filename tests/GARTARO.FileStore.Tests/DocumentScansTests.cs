@@ -56,4 +56,26 @@ public class DocumentScansTests
         Assert.Equal(new[] { "passport" }, bridge.Statistics.ToArray());
         Assert.Equal("Копия_паспорта.pdf", Assert.Single(controller.LoadDocuments().DocumentsList).Name);
     }
+
+    [Fact]
+    public void A_scan_deleted_from_the_tabs_page_leaves_the_managers_folder_and_the_list()
+    {
+        var root = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "gartaroa_fm_" + Guid.NewGuid().ToString("N"))).FullName;
+        var bridge = new Bridge { Folder = Directory.CreateDirectory(Path.Combine(root, "Manager")).FullName };
+        var scan = Path.Combine(bridge.Folder, "Копия_паспорта.pdf");
+        File.WriteAllText(scan, "%PDF-1.4");
+        bridge.Stored = new DocumentScanList { DocumentsList = { new DocumentScan { Type = "паспорт", Name = "Копия_паспорта.pdf", FilePath = "Копия_паспорта.pdf" } } };
+
+        using (var tab = new UCDocumentScansTab())
+        {
+            tab.Init(new ManagerDocScanController(bridge, Guid.NewGuid()));
+            // The page holds each scan as the tab lists it: its path as a file URL.
+            tab.DeleteDocument("{\"type\":\"паспорт\",\"name\":\"Копия_паспорта.pdf\",\"path\":" + Newtonsoft.Json.JsonConvert.ToString(new Uri(scan).ToString()) + "}");
+            var until = DateTime.Now.AddSeconds(30);
+            while (File.Exists(scan) && DateTime.Now < until)
+                Application.DoEvents();
+        }
+        Assert.False(File.Exists(scan));
+        Assert.Empty(bridge.Stored.DocumentsList);
+    }
 }
