@@ -79,17 +79,17 @@ public sealed class PageScript : IDisposable
     public void Fill(string name, string value) =>
         Run("(function (e) { var l = document.getElementsByTagName('label'); for (var i = 0; !e && i < l.length; i++) { if (l[i].textContent === " +
             Json(name + " ") + ") { e = l[i].getElementsByTagName('input')[0]; } } if (!e) { throw new Error('no field " + name + "'); } e.value = " +
-            Json(value) + "; e.dispatchEvent(new Event('change')); })(document.getElementById(" + Json(name) + "))");
+            Json(value) + "; if (e.onchange) { e.onchange(); } })(document.getElementById(" + Json(name) + "))");
 
     /// <summary>Chooses the option of the select with that id whose text contains text.</summary>
     public void Choose(string id, string text) =>
         Run("(function (s) { for (var i = 0; i < s.options.length; i++) { if (s.options[i].text.indexOf(" + Json(text) +
-            ") >= 0) { s.value = s.options[i].value; s.dispatchEvent(new Event('change')); return; } } throw new Error('no option " + text + "'); })(document.getElementById('" + id + "'))");
+            ") >= 0) { s.value = s.options[i].value; if (s.onchange) { s.onchange(); } return; } } throw new Error('no option " + text + "'); })(document.getElementById('" + id + "'))");
 
     /// <summary>Presses the button whose text is text.</summary>
     public void Press(string text) =>
         Run("(function () { var b = document.getElementsByTagName('button'); for (var i = 0; i < b.length; i++) { if (b[i].textContent === " +
-            Json(text) + ") { b[i].click(); return; } } throw new Error('no button " + text + "'); })()");
+            Json(text) + ") { b[i].onclick(); return; } } throw new Error('no button " + text + "'); })()");
 
     static string Json(string text) => Newtonsoft.Json.JsonConvert.SerializeObject(text);
 

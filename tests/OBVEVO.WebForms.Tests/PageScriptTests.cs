@@ -5,7 +5,10 @@ using OBVEVO.Data;
 using OBVEVO.Domain.Debtor;
 using OBVEVO.Domain.Procedures;
 using OBVEVO.WebForms.Helpers;
+using Newtonsoft.Json;
 using Xunit;
+using MoveProcedureForm = CreditorClaims.MoveProcedureForm;
+using ManProcMoveProcedure = OBVEVO.ManagerProcedureSerialization.ManProcMoveProcedure;
 using ProcedureCreateForm = ManagerProcedureForms.ProcedureCreateForm;
 using RegistrationChoice = ManagerProcedureForms.RegistrationChoice;
 
@@ -60,6 +63,33 @@ public class PageScriptTests : IDisposable
             Assert.Equal(new Guid("0000000a-0000-0000-0000-000000000000"), form.CourtProcInfo.ProcedureType);
             Assert.Equal("ООО Ромашка", form.CourtProcInfo.Debtor.ShortName);
             Assert.Equal(form.CourtProcInfo.CourtID, Scalar("SELECT contact_id FROM Contact WHERE lastname = 'Арбитражный суд города Москвы'"));
+        }
+    }
+
+    /// <summary>
+    /// A procedure of property realization moves to debt restructuring chosen on the page: OK hands the form the move
+    /// with both types and the procedure's dates. (OkButton reads the move through the page's getContentFromForm in its
+    /// own WebBrowser, which Mono's cannot script: the press reaches OkButton and fails there, and the move is read from
+    /// the page as OkButton reads it.)
+    /// </summary>
+    [Fact]
+    public void A_move_hands_the_form_the_new_type_chosen_on_the_page()
+    {
+        Guid debtorId = Guid.NewGuid(), manProcId = Guid.NewGuid();
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "Иванов Иван Иванович"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manProcId), ("manager_id", _managerId), ("deptor_id", debtorId),
+            ("procedure_id", new Guid("0000000a-0000-0000-0000-000000000000")), ("procedure_start", new DateTime(2024, 2, 1)));
+        using (var form = new MoveProcedureForm(manProcId))
+        using (var page = new PageScript(Page(PathHelper.ManagerProcedureMove), form))
+        {
+            page.Choose("type", "Реструктуризация долгов");
+            Assert.Contains("BrowserExtension", Record.Exception(() => page.Press("ОК")).GetBaseException().StackTrace);
+
+            Assert.Empty(page.Boxes);
+            var move = JsonConvert.DeserializeObject<ManProcMoveProcedure>(page.Run("window.getContentFromForm()"));
+            Assert.Equal(new Guid("00000009-0000-0000-0000-000000000000"), move.NewProcedureType.TypeId);
+            Assert.Equal(new Guid("0000000a-0000-0000-0000-000000000000"), move.CurrentProcedureType.TypeId);
+            Assert.Equal("01.02.2024", move.BeginFoundation.DocDate);
         }
     }
 
