@@ -1,12 +1,18 @@
 using System;
 using System.IO;
+using System.Reflection;
+using System.Runtime.Serialization;
 using System.Windows.Forms;
 using OBVEVO.Data;
 using OBVEVO.Domain.Debtor;
 using OBVEVO.Domain.Procedures;
+using OBVEVO.UIBase;
 using OBVEVO.WebForms.Helpers;
 using Newtonsoft.Json;
 using Xunit;
+using MassRepaymentForm2 = CreditorClaims.MassRepaymentForm2;
+using MainController = ManagerProcedureForms.MainController;
+using WorkspaceState = CreditorClaims.WorkspaceState;
 using MoveProcedureForm = CreditorClaims.MoveProcedureForm;
 using ManProcMoveProcedure = OBVEVO.ManagerProcedureSerialization.ManProcMoveProcedure;
 using ProcedureCreateForm = ManagerProcedureForms.ProcedureCreateForm;
@@ -24,7 +30,7 @@ public class PageScriptTests : IDisposable
 
     public PageScriptTests()
     {
-        _db.Insert("Manager", ("manager_id", _managerId), ("lastname", "Петров"), ("firstname", "Пётр"), ("middlename", "Петрович"));
+        _db.Insert("Manager", ("manager_id", _managerId), ("lastname", "Петров"), ("firstname", "Пётр"), ("middlename", "Петрович"), ("inn", "770000000001"));
         DB.g_Connection = _db.Open();
     }
 
@@ -38,6 +44,24 @@ public class PageScriptTests : IDisposable
             cmd.CommandText = sql;
             return cmd.ExecuteScalar();
         }
+    }
+
+    /// <summary>
+    /// The main window's controller over the debtor's procedure, as MainForm2 makes it (without its constructor, whose
+    /// registration with the window manager loads WPF): the forms read the current procedure from its state.
+    /// </summary>
+    void Select(Guid debtorId, Guid procedureTypeId)
+    {
+        var view = new BaseView();
+        OBVEVO.Common.GAppContext.Instance.MainForm = new Form();
+        var state = new WorkspaceState(view);
+        var controller = (MainController)FormatterServices.GetUninitializedObject(typeof(MainController));
+        typeof(AMABaseController).GetField("pView", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(controller, view);
+        typeof(AMABaseController).GetField("m_Inst", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, controller);
+        view.Controller = controller;
+        WorkspaceState.CurrentManagerId = _managerId;
+        state.ProcedureID = procedureTypeId;
+        state.DebtorID = debtorId;
     }
 
     /// <summary>
@@ -93,8 +117,45 @@ public class PageScriptTests : IDisposable
         }
     }
 
+    /// <summary>
+    /// A claim repaid from the page: its sum typed, the debtor's bank account and the account group chosen from the
+    /// form's lists, confirmed outcomes: the repayment is in the claim's history and the outcome on the chosen accounts.
+    /// </summary>
+    [Fact]
+    public void A_mass_repayment_pays_the_typed_sum_from_the_chosen_accounts()
+    {
+        Guid debtorId = Guid.NewGuid(), manProcId = Guid.NewGuid(), bankId = Guid.NewGuid(), bankAccountId = Guid.NewGuid(), groupId = Guid.NewGuid();
+        Guid creditorId = Guid.NewGuid(), registryId = Guid.NewGuid(), claimId = Guid.NewGuid(), type = new Guid("00000006-0000-0000-0000-000000000000");
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "ООО Должник"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manProcId), ("manager_id", _managerId), ("deptor_id", debtorId), ("procedure_id", type));
+        _db.Insert("Account", ("account_id", Guid.NewGuid()), ("manproc_id", manProcId), ("account_name", "Собственные средства АУ"), ("account_group", 0));
+        _db.Insert("Account", ("account_id", groupId), ("manproc_id", manProcId), ("account_name", "Основной счёт"), ("account_group", 1));
+        _db.Insert("Contact", ("contact_id", bankId), ("lastname", "ПАО Банк"));
+        _db.Insert("DeptorAccount", ("deptor_account_id", bankAccountId), ("deptor_id", debtorId), ("account_contact_id", bankId),
+            ("account", "40702810000000000001"), ("account_type", 1));
+        _db.Insert("Contact", ("contact_id", creditorId), ("lastname", "ООО Кредитор"));
+        _db.Insert("CreditorRegistry", ("registry_id", registryId), ("root_id", registryId), ("manproc_id", manProcId), ("contact_id", creditorId), ("queue", 3), ("part", 2));
+        _db.Insert("CreditorClaim", ("claim_id", claimId), ("root_id", claimId), ("registry_id", registryId), ("claim_sum", 1000m),
+            ("include", true), ("is_archive", false), ("date_in", new DateTime(2024, 1, 10)));
+        Select(debtorId, type);
+        using (var form = new MassRepaymentForm2(manProcId, type, debtorId))
+        using (var page = new PageScript(Page(PathHelper.MassRepaymentHtmlPath), form))
+        {
+            page.Fill("WillBeRepaid", "300");
+            page.Choose("account", "40702810000000000001");
+            page.Choose("group", "Основной счёт");
+            page.Choose("outcomes", "подтверждённые");
+            page.Press("Погасить");
+
+            Assert.Equal(new[] { "Провести погашение требований?" }, page.Boxes);
+            Assert.Equal(300m, Scalar($"SELECT sum_paid FROM CreditorClaimHistory WHERE claim_id = '{claimId}'"));
+            Assert.Equal(bankAccountId, Scalar($"SELECT deptor_account_id FROM AccountTransaction WHERE account_id = '{groupId}' AND amount = -300"));
+        }
+    }
+
     public void Dispose()
     {
+        typeof(AMABaseController).GetField("m_Inst", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
         DB.g_Connection?.Dispose();
         DB.g_Connection = null;
         _db.Dispose();
