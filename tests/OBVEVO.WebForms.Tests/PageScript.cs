@@ -41,10 +41,6 @@ public sealed class PageScript : IDisposable
         var folder = Path.GetDirectoryName(page);
         var html = Regex.Replace(File.ReadAllText(page), "<script src=\"([^\"]+)\"></script>",
             m => "<script>" + File.ReadAllText(Path.Combine(folder, m.Groups[1].Value)) + "</script>");
-        var prelude = "<script>" + Prelude + "window.__error = ''; window.onerror = function (message) { window.__error = message; };\n" +
-            (webView2 ? "window.chrome = { webview: { hostObjects: { sync: { external: window.external } } } };" : "") + "</script>";
-        var head = html.IndexOf("<head>") >= 0 ? html.IndexOf("<head>") + 6 : html.IndexOf("<body>") + 6;
-        html = html.Insert(head, prelude);
         _boxes.Tick += (s, e) =>
         {
             foreach (var box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name.Contains("MessageBox")).ToList())
@@ -55,24 +51,15 @@ public sealed class PageScript : IDisposable
             }
         };
         _boxes.Start();
-        var context = BrowsingContext.New(Configuration.Default.With(_js));
-        Document = context.OpenAsync(r => r.Content(html).Address(new Uri(page).AbsoluteUri)).Result;
-        Check();
+        // The scripts run in order once the page is parsed (the pages' scripts stand after what they use), so that an
+        // error in any of them, the bridge's included, is thrown here.
+        Document = BrowsingContext.New(Configuration.Default).OpenAsync(r => r.Content(html).Address(new Uri(page).AbsoluteUri)).Result;
+        Run(Prelude + (webView2 ? "window.chrome = { webview: { hostObjects: { sync: { external: window.external } } } };" : ""));
+        foreach (var script in Document.QuerySelectorAll("script").ToList()) Run(script.TextContent);
     }
 
-    /// <summary>Runs script in the page and gives its value as text; a script error is thrown.</summary>
-    public string Run(string script)
-    {
-        var value = _js.EvaluateScript(Document, "window.__error = ''; " + script, null, null)?.ToString();
-        Check();
-        return value;
-    }
-
-    void Check()
-    {
-        var error = _js.EvaluateScript(Document, "window.__error", null, null)?.ToString();
-        if (error != "") throw new InvalidOperationException("the page's script failed: " + error);
-    }
+    /// <summary>Runs script in the page and gives its value as text; an error is thrown.</summary>
+    public string Run(string script) => _js.EvaluateScript(Document, script, null, null)?.ToString();
 
     /// <summary>Types value into the element with that id, or into the field labelled name (forms.js's fields), and
     /// lets the page see the change.</summary>

@@ -10,6 +10,9 @@ using OBVEVO.UIBase;
 using OBVEVO.WebForms.Helpers;
 using Newtonsoft.Json;
 using Xunit;
+using OutcomeForm = ManagerProcedureForms.OutcomeForm;
+using IncomeForm = ManagerProcedureForms.AccountTransactionIncomeForm;
+using TransferForm = CreditorClaims.AccountTransactionTransferForm;
 using MassRepaymentForm2 = CreditorClaims.MassRepaymentForm2;
 using MainController = ManagerProcedureForms.MainController;
 using WorkspaceState = CreditorClaims.WorkspaceState;
@@ -60,6 +63,7 @@ public class PageScriptTests : IDisposable
         typeof(AMABaseController).GetField("m_Inst", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, controller);
         view.Controller = controller;
         WorkspaceState.CurrentManagerId = _managerId;
+        WorkspaceState.CurrentUser = new GARTARO.Domain.User { Id = Guid.NewGuid(), ManagerId = _managerId };
         state.ProcedureID = procedureTypeId;
         state.DebtorID = debtorId;
     }
@@ -150,6 +154,61 @@ public class PageScriptTests : IDisposable
             Assert.Equal(new[] { "Провести погашение требований?" }, page.Boxes);
             Assert.Equal(300m, Scalar($"SELECT sum_paid FROM CreditorClaimHistory WHERE claim_id = '{claimId}'"));
             Assert.Equal(bankAccountId, Scalar($"SELECT deptor_account_id FROM AccountTransaction WHERE account_id = '{groupId}' AND amount = -300"));
+        }
+    }
+
+    /// <summary>
+    /// A new outcome: its sum typed, its account, kind, debtor's bank account and payee chosen from the form's lists: the
+    /// transaction is saved on them.
+    /// </summary>
+    [Fact]
+    public void A_new_outcome_is_saved_with_the_sum_typed_and_the_items_chosen()
+    {
+        Guid debtorId = Guid.NewGuid(), manProcId = Guid.NewGuid(), accountId = Guid.NewGuid(), bankId = Guid.NewGuid(), bankAccountId = Guid.NewGuid();
+        var type = new Guid("00000006-0000-0000-0000-000000000000");
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "ООО Должник"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manProcId), ("manager_id", _managerId), ("deptor_id", debtorId), ("procedure_id", type));
+        _db.Insert("Account", ("account_id", accountId), ("manproc_id", manProcId), ("account_name", "Основной счёт"), ("account_group", 1));
+        _db.Insert("Contact", ("contact_id", bankId), ("lastname", "ПАО Банк"));
+        _db.Insert("DeptorAccount", ("deptor_account_id", bankAccountId), ("deptor_id", debtorId), ("account_contact_id", bankId),
+            ("account", "40702810000000000001"), ("account_type", 1));
+        _db.Insert("AccountCategory", ("category_id", Guid.NewGuid()), ("category_name", "Почтовые расходы"), ("category_type", "E"));
+        _db.Insert("Contact", ("contact_id", Guid.NewGuid()), ("lastname", "ООО Почта"), ("type_id", new Guid("00000003-0000-0000-0000-000000000000")));
+        // The contact lists (CreditorMapper) read every text of a contact unchecked; the program's contacts hold them.
+        Scalar("DO $$ DECLARE c text; BEGIN FOR c IN SELECT column_name FROM information_schema.columns WHERE table_name = 'contact' " +
+            "AND data_type IN ('character varying', 'text') LOOP EXECUTE format('UPDATE Contact SET %I = '''' WHERE %I IS NULL', c, c); END LOOP; " +
+            "UPDATE Contact SET type_id = '00000006-0000-0000-0000-000000000000' WHERE type_id IS NULL; END $$");
+        Select(debtorId, type);
+        using (var form = new OutcomeForm(manProcId, Guid.Empty, null))
+        using (var page = new PageScript(Page(PathHelper.AccountTransactionOutcomePath), form))
+        {
+            page.Fill("sum", "250");
+            page.Choose("account", "Основной счёт");
+            page.Choose("type", "Почтовые расходы");
+            page.Choose("bankAccount", "40702810000000000001");
+            page.Choose("recipient", "ООО Почта");
+            page.Press("Сохранить");
+
+            Assert.Empty(page.Boxes);
+            Assert.Equal(-250m, Scalar($"SELECT amount FROM AccountTransaction WHERE account_id = '{accountId}' AND category = 'Почтовые расходы' " +
+                $"AND deptor_account_id = '{bankAccountId}' AND payer = 'ООО Почта'"));
+        }
+    }
+
+    /// <summary>The income and transfer forms serve only the base form's members: the page shows the form's name and version and closes it.</summary>
+    [Theory]
+    [InlineData("income")]
+    [InlineData("transfer")]
+    public void The_income_and_transfer_pages_show_their_form_and_close_it(string page)
+    {
+        Select(Guid.Empty, Guid.Empty);
+        using (var form = page == "income" ? (OBVEVO.WebForms.WebBrowserFormBase)new IncomeForm(Guid.Empty) : new TransferForm(Guid.Empty))
+        using (var script = new PageScript(Page(page == "income" ? PathHelper.AccountTransactionIncomePath : PathHelper.AccountTransactionTransferPath), form))
+        {
+            form.Show();
+            Assert.Equal(form.GetFormName() + " " + form.GetVersion(), script.Run("el('version').textContent"));
+            script.Press("Закрыть");
+            Assert.True(form.IsDisposed);
         }
     }
 
