@@ -19,7 +19,7 @@ using Xunit;
 /// </summary>
 public class PacketRequestTests
 {
-    static readonly Guid DebtorId = Guid.NewGuid();
+    internal static readonly Guid DebtorId = Guid.NewGuid();
 
     [Fact]
     public void Settings_list_every_request_kind_by_name_with_the_reply_period_stored_under_its_number()
@@ -124,7 +124,7 @@ public class PacketRequestTests
         Assert.Equal(("rpss-1", "token"), (manager.RpssApiId, manager.RpssApiToken));
     }
 
-    static Mock<IPacketRequestBridge> Bridge(string templates)
+    internal static Mock<IPacketRequestBridge> Bridge(string templates)
     {
         var bridge = new Mock<IPacketRequestBridge>();
         bridge.SetupGet(b => b.DebtorId).Returns(DebtorId);
@@ -133,7 +133,7 @@ public class PacketRequestTests
     }
 
     /// <summary>An empty tree of the program's request templates (html/…/packetRequest/regulationOrg).</summary>
-    static string Templates()
+    internal static string Templates()
     {
         var root = Path.Combine(Path.GetTempPath(), "packetreq_" + Guid.NewGuid().ToString("N"));
         Directory.CreateDirectory(Path.Combine(root, "packetRequest", "regulationOrg", "child", "RI"));

@@ -12,7 +12,7 @@ using AngleSharp.Scripting;
 /// A page of the program run as its form shows it: the HTML in AngleSharp's DOM with its scripts (the page's own and
 /// those it loads by src) run by AngleSharp.Js, and the form's bridge object as the page's window.external (for a
 /// WebView2 page also as chrome.webview.hostObjects.sync.external). The engine lacks a few members IE's page model
-/// has (new Option, prompt, an element's style, a select's onchange): a first script supplies them. The message boxes the bridge shows
+/// has (new Option, prompt, an element's style and innerText, a select's onchange): a first script supplies them. The message boxes the bridge shows
 /// while a script runs are answered (Answer, Yes by default) and their texts kept (Boxes); alert() texts are kept too.
 /// </summary>
 public sealed class PageScript : IDisposable
@@ -20,6 +20,7 @@ public sealed class PageScript : IDisposable
     const string Prelude =
         "function Option(text, value) { var o = document.createElement('option'); o.text = text; o.value = value === undefined ? text : value; return o; }\n" +
         "Object.defineProperty(EventTarget.prototype, 'style', { get: function () { return this.__style || (this.__style = {}); } });\n" +
+        "Object.defineProperty(EventTarget.prototype, 'innerText', { get: function () { return this.textContent; }, set: function (t) { this.textContent = t; } });\n" +
         "Object.defineProperty(HTMLSelectElement.prototype, 'onchange', { get: function () { return this.__onchange || null; }, set: function (f) {\n" +
         "    if (this.__onchange) { this.removeEventListener('change', this.__onchange); } this.__onchange = f; if (f) { this.addEventListener('change', f); } } });\n" +
         "window.prompt = function () { return null; };\n" +

@@ -5,6 +5,8 @@
 var ext = chrome.webview.hostObjects.sync.external, waits = {}, info = JSON.parse(ext.GetContent()), requests = [];
 var header = '<html><head><meta charset="utf-8">', styles = '<style>body { font: 12pt "Times New Roman"; } p { margin: 0 0 6pt; }</style>';
 function $(id) { return document.getElementById(id); }
+// GetContent writes with TypeNameHandling.All, so each array of the content arrives as {$type, $values}.
+function list(v) { return v == null ? [] : v.$values || v; }
 function wait(id, done, failed) { waits[id] = [done || function () { }, failed]; }
 function log(text) { $('log').innerText += text + '\n'; }
 window.externalObj = {
@@ -27,7 +29,7 @@ function names(persons) {
 // The letter around a body: recipient, sender, number and date, the procedure, the body, the signature.
 function letter(request, body) {
     var data = { debtor: info.debtor, manager: info.manager, managerProcedure: info.managerProcedure, org: request.orgInfo,
-        about: names(request.personList), nowDate: info.nowDate, mailOutNumber: request.mailOutNumber || info.mailOutNumber };
+        about: names(request.personList), nowDate: info.nowDate, mailOutNumber: request.mailOutNumber || (info.mailOutInfo || {}).mailOutNumber };
     return fill('<p style="text-align: right">{{org.title}}<br>{{org.address}}</p>'
         + '<p style="text-align: right">{{managerProcedure.managerTitles.nominative}} {{manager.fullNames.nominative}}</p>'
         + '<p>Исх. № {{mailOutNumber}} от {{nowDate}}</p><p style="text-align: center"><b>Запрос</b></p>'
