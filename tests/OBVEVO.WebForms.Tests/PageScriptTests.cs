@@ -1,0 +1,222 @@
+using System;
+using System.IO;
+using System.Reflection;
+using System.Runtime.Serialization;
+using System.Windows.Forms;
+using OBVEVO.Data;
+using OBVEVO.Domain.Debtor;
+using OBVEVO.Domain.Procedures;
+using OBVEVO.UIBase;
+using OBVEVO.WebForms.Helpers;
+using Newtonsoft.Json;
+using Xunit;
+using OutcomeForm = ManagerProcedureForms.OutcomeForm;
+using IncomeForm = ManagerProcedureForms.AccountTransactionIncomeForm;
+using TransferForm = CreditorClaims.AccountTransactionTransferForm;
+using MassRepaymentForm2 = CreditorClaims.MassRepaymentForm2;
+using MainController = ManagerProcedureForms.MainController;
+using WorkspaceState = CreditorClaims.WorkspaceState;
+using MoveProcedureForm = CreditorClaims.MoveProcedureForm;
+using ManProcMoveProcedure = OBVEVO.ManagerProcedureSerialization.ManProcMoveProcedure;
+using ProcedureCreateForm = ManagerProcedureForms.ProcedureCreateForm;
+using RegistrationChoice = ManagerProcedureForms.RegistrationChoice;
+
+/// <summary>
+/// The program's pages run with their forms as the forms show them (PageScript): the form, made as the program
+/// makes it, is the page's window.external; a field is filled, the page's save pressed, and what the form took
+/// (and saved in a database made from the schema) read back.
+/// </summary>
+public class PageScriptTests : IDisposable
+{
+    readonly SchemaDatabase _db = new SchemaDatabase();
+    readonly Guid _managerId = Guid.NewGuid();
+
+    public PageScriptTests()
+    {
+        _db.Insert("Manager", ("manager_id", _managerId), ("lastname", "Петров"), ("firstname", "Пётр"), ("middlename", "Петрович"), ("inn", "770000000001"));
+        DB.g_Connection = _db.Open();
+    }
+
+    static string Page(string path) => path.Replace('\\', Path.DirectorySeparatorChar);
+
+    object Scalar(string sql)
+    {
+        using (var conn = _db.Open())
+        using (var cmd = conn.CreateCommand())
+        {
+            cmd.CommandText = sql;
+            return cmd.ExecuteScalar();
+        }
+    }
+
+    /// <summary>
+    /// The main window's controller over the debtor's procedure, as MainForm2 makes it (without its constructor, whose
+    /// registration with the window manager loads WPF): the forms read the current procedure from its state.
+    /// </summary>
+    void Select(Guid debtorId, Guid procedureTypeId)
+    {
+        var view = new BaseView();
+        OBVEVO.Common.GAppContext.Instance.MainForm = new Form();
+        var state = new WorkspaceState(view);
+        var controller = (MainController)FormatterServices.GetUninitializedObject(typeof(MainController));
+        typeof(AMABaseController).GetField("pView", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(controller, view);
+        typeof(AMABaseController).GetField("m_Inst", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, controller);
+        view.Controller = controller;
+        WorkspaceState.CurrentManagerId = _managerId;
+        WorkspaceState.CurrentUser = new GARTARO.Domain.User { Id = Guid.NewGuid(), ManagerId = _managerId };
+        state.ProcedureID = procedureTypeId;
+        state.DebtorID = debtorId;
+    }
+
+    /// <summary>
+    /// The procedure chosen in the list opens on the page; its type chosen, its court typed and «Создать» pressed, the
+    /// form closes with the procedure to register (its court written to the contacts).
+    /// </summary>
+    [Fact]
+    public void A_new_procedure_is_registered_with_the_type_and_court_set_on_the_page()
+    {
+        var chosen = new CourtProcedureInfo { ManagerId = _managerId, OrderNumber = "А40-1/2024",
+            Debtor = new CourtDebtorInfo { ShortName = "ООО Ромашка", FullName = "ООО Ромашка", Inn = "7701000001" } };
+        using (var form = new ProcedureCreateForm(chosen, _managerId, true, false))
+        using (var page = new PageScript(Page(PathHelper.CreateProcedureHtmlPath), form))
+        {
+            Assert.Equal("А40-1/2024", page.Run("model.OrderNumber"));
+            page.Choose("type", "Реализация имущества");
+            page.Fill("CourtName", "Арбитражный суд города Москвы");
+            page.Press("Создать");
+
+            Assert.Empty(page.Boxes);
+            Assert.Equal(DialogResult.OK, form.DialogResult);
+            Assert.Equal(RegistrationChoice.RegisterProcedure, form._exitAction);
+            Assert.Equal(new Guid("0000000a-0000-0000-0000-000000000000"), form.CourtProcInfo.ProcedureType);
+            Assert.Equal("ООО Ромашка", form.CourtProcInfo.Debtor.ShortName);
+            Assert.Equal(form.CourtProcInfo.CourtID, Scalar("SELECT contact_id FROM Contact WHERE lastname = 'Арбитражный суд города Москвы'"));
+        }
+    }
+
+    /// <summary>
+    /// A procedure of property realization moves to debt restructuring chosen on the page: OK hands the form the move
+    /// with both types and the procedure's dates. (OkButton reads the move through the page's getContentFromForm in its
+    /// own WebBrowser, which Mono's cannot script: the press reaches OkButton and fails there, and the move is read from
+    /// the page as OkButton reads it.)
+    /// </summary>
+    [Fact]
+    public void A_move_hands_the_form_the_new_type_chosen_on_the_page()
+    {
+        Guid debtorId = Guid.NewGuid(), manProcId = Guid.NewGuid();
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "Иванов Иван Иванович"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manProcId), ("manager_id", _managerId), ("deptor_id", debtorId),
+            ("procedure_id", new Guid("0000000a-0000-0000-0000-000000000000")), ("procedure_start", new DateTime(2024, 2, 1)));
+        using (var form = new MoveProcedureForm(manProcId))
+        using (var page = new PageScript(Page(PathHelper.ManagerProcedureMove), form))
+        {
+            page.Choose("type", "Реструктуризация долгов");
+            Assert.Contains("BrowserExtension", Record.Exception(() => page.Press("ОК")).GetBaseException().StackTrace);
+
+            Assert.Empty(page.Boxes);
+            var move = JsonConvert.DeserializeObject<ManProcMoveProcedure>(page.Run("window.getContentFromForm()"));
+            Assert.Equal(new Guid("00000009-0000-0000-0000-000000000000"), move.NewProcedureType.TypeId);
+            Assert.Equal(new Guid("0000000a-0000-0000-0000-000000000000"), move.CurrentProcedureType.TypeId);
+            Assert.Equal("01.02.2024", move.BeginFoundation.DocDate);
+        }
+    }
+
+    /// <summary>
+    /// A claim repaid from the page: its sum typed, the debtor's bank account and the account group chosen from the
+    /// form's lists, confirmed outcomes: the repayment is in the claim's history and the outcome on the chosen accounts.
+    /// </summary>
+    [Fact]
+    public void A_mass_repayment_pays_the_typed_sum_from_the_chosen_accounts()
+    {
+        Guid debtorId = Guid.NewGuid(), manProcId = Guid.NewGuid(), bankId = Guid.NewGuid(), bankAccountId = Guid.NewGuid(), groupId = Guid.NewGuid();
+        Guid creditorId = Guid.NewGuid(), registryId = Guid.NewGuid(), claimId = Guid.NewGuid(), type = new Guid("00000006-0000-0000-0000-000000000000");
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "ООО Должник"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manProcId), ("manager_id", _managerId), ("deptor_id", debtorId), ("procedure_id", type));
+        _db.Insert("Account", ("account_id", Guid.NewGuid()), ("manproc_id", manProcId), ("account_name", "Собственные средства АУ"), ("account_group", 0));
+        _db.Insert("Account", ("account_id", groupId), ("manproc_id", manProcId), ("account_name", "Основной счёт"), ("account_group", 1));
+        _db.Insert("Contact", ("contact_id", bankId), ("lastname", "ПАО Банк"));
+        _db.Insert("DeptorAccount", ("deptor_account_id", bankAccountId), ("deptor_id", debtorId), ("account_contact_id", bankId),
+            ("account", "40702810000000000001"), ("account_type", 1));
+        _db.Insert("Contact", ("contact_id", creditorId), ("lastname", "ООО Кредитор"));
+        _db.Insert("CreditorRegistry", ("registry_id", registryId), ("root_id", registryId), ("manproc_id", manProcId), ("contact_id", creditorId), ("queue", 3), ("part", 2));
+        _db.Insert("CreditorClaim", ("claim_id", claimId), ("root_id", claimId), ("registry_id", registryId), ("claim_sum", 1000m),
+            ("include", true), ("is_archive", false), ("date_in", new DateTime(2024, 1, 10)));
+        Select(debtorId, type);
+        using (var form = new MassRepaymentForm2(manProcId, type, debtorId))
+        using (var page = new PageScript(Page(PathHelper.MassRepaymentHtmlPath), form))
+        {
+            page.Fill("WillBeRepaid", "300");
+            page.Choose("account", "40702810000000000001");
+            page.Choose("group", "Основной счёт");
+            page.Choose("outcomes", "подтверждённые");
+            page.Press("Погасить");
+
+            Assert.Equal(new[] { "Провести погашение требований?" }, page.Boxes);
+            Assert.Equal(300m, Scalar($"SELECT sum_paid FROM CreditorClaimHistory WHERE claim_id = '{claimId}'"));
+            Assert.Equal(bankAccountId, Scalar($"SELECT deptor_account_id FROM AccountTransaction WHERE account_id = '{groupId}' AND amount = -300"));
+        }
+    }
+
+    /// <summary>
+    /// A new outcome: its sum typed, its account, kind, debtor's bank account and payee chosen from the form's lists: the
+    /// transaction is saved on them.
+    /// </summary>
+    [Fact]
+    public void A_new_outcome_is_saved_with_the_sum_typed_and_the_items_chosen()
+    {
+        Guid debtorId = Guid.NewGuid(), manProcId = Guid.NewGuid(), accountId = Guid.NewGuid(), bankId = Guid.NewGuid(), bankAccountId = Guid.NewGuid();
+        var type = new Guid("00000006-0000-0000-0000-000000000000");
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "ООО Должник"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manProcId), ("manager_id", _managerId), ("deptor_id", debtorId), ("procedure_id", type));
+        _db.Insert("Account", ("account_id", accountId), ("manproc_id", manProcId), ("account_name", "Основной счёт"), ("account_group", 1));
+        _db.Insert("Contact", ("contact_id", bankId), ("lastname", "ПАО Банк"));
+        _db.Insert("DeptorAccount", ("deptor_account_id", bankAccountId), ("deptor_id", debtorId), ("account_contact_id", bankId),
+            ("account", "40702810000000000001"), ("account_type", 1));
+        _db.Insert("AccountCategory", ("category_id", Guid.NewGuid()), ("category_name", "Почтовые расходы"), ("category_type", "E"));
+        _db.Insert("Contact", ("contact_id", Guid.NewGuid()), ("lastname", "ООО Почта"), ("type_id", new Guid("00000003-0000-0000-0000-000000000000")));
+        // The contact lists (CreditorMapper) read every text of a contact unchecked; the program's contacts hold them.
+        Scalar("DO $$ DECLARE c text; BEGIN FOR c IN SELECT column_name FROM information_schema.columns WHERE table_name = 'contact' " +
+            "AND data_type IN ('character varying', 'text') LOOP EXECUTE format('UPDATE Contact SET %I = '''' WHERE %I IS NULL', c, c); END LOOP; " +
+            "UPDATE Contact SET type_id = '00000006-0000-0000-0000-000000000000' WHERE type_id IS NULL; END $$");
+        Select(debtorId, type);
+        using (var form = new OutcomeForm(manProcId, Guid.Empty, null))
+        using (var page = new PageScript(Page(PathHelper.AccountTransactionOutcomePath), form))
+        {
+            page.Fill("sum", "250");
+            page.Choose("account", "Основной счёт");
+            page.Choose("type", "Почтовые расходы");
+            page.Choose("bankAccount", "40702810000000000001");
+            page.Choose("recipient", "ООО Почта");
+            page.Press("Сохранить");
+
+            Assert.Empty(page.Boxes);
+            Assert.Equal(-250m, Scalar($"SELECT amount FROM AccountTransaction WHERE account_id = '{accountId}' AND category = 'Почтовые расходы' " +
+                $"AND deptor_account_id = '{bankAccountId}' AND payer = 'ООО Почта'"));
+        }
+    }
+
+    /// <summary>The income and transfer forms serve only the base form's members: the page shows the form's name and version and closes it.</summary>
+    [Theory]
+    [InlineData("income")]
+    [InlineData("transfer")]
+    public void The_income_and_transfer_pages_show_their_form_and_close_it(string page)
+    {
+        Select(Guid.Empty, Guid.Empty);
+        using (var form = page == "income" ? (OBVEVO.WebForms.WebBrowserFormBase)new IncomeForm(Guid.Empty) : new TransferForm(Guid.Empty))
+        using (var script = new PageScript(Page(page == "income" ? PathHelper.AccountTransactionIncomePath : PathHelper.AccountTransactionTransferPath), form))
+        {
+            form.Show();
+            Assert.Equal(form.GetFormName() + " " + form.GetVersion(), script.Run("el('version').textContent"));
+            script.Press("Закрыть");
+            Assert.True(form.IsDisposed);
+        }
+    }
+
+    public void Dispose()
+    {
+        typeof(AMABaseController).GetField("m_Inst", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
+        DB.g_Connection?.Dispose();
+        DB.g_Connection = null;
+        _db.Dispose();
+    }
+}
