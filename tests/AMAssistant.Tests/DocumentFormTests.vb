@@ -14,7 +14,7 @@ Imports OBVEVO.UIBase
 Public Class DocumentFormTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _manProcId As Guid = Guid.NewGuid()
     Private ReadOnly _managerId As Guid = Guid.NewGuid()
     Private ReadOnly _deptorId As Guid = Guid.NewGuid()
@@ -23,28 +23,15 @@ Public Class DocumentFormTests
     Private ReadOnly _documentId As Guid = Util.ConvertLongToGuid(900101)
     Private ReadOnly _procedureId As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings)
 
-    Private Shared Sub Execute(sql As String, ParamArray values As Object())
-        Using command = DB.g_Connection.CreateCommand()
-            command.CommandText = sql
-            For i = 0 To values.Length - 1
-                Dim parameter = command.CreateParameter()
-                parameter.ParameterName = "@p" & i
-                parameter.Value = values(i)
-                command.Parameters.Add(parameter)
-            Next
-            command.ExecuteNonQuery()
-        End Using
-    End Sub
-
     Public Sub New()
-        Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", _deptorId)
-        Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
-        Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES (@p0, @p1, @p2, @p3)", _manProcId, _managerId, _procedureId, _deptorId)
-        Execute("INSERT INTO Contact (contact_id, type_id, lastname, inn) VALUES (@p0, @p1, 'ПАО Банк', '7700000001')", _creditorId, DBCommon.GetGuid(DBCommon.ContactType.Company))
-        Execute("INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Уведомление кредитора', 'report.xsl', 'html', @p1, false, false)", _documentId, CInt(DBCommon.DocumentType.Request))
-        Execute("INSERT INTO ActionDocument (action_id, document_id, procedure_id) VALUES (@p0, @p1, @p2)", _actionId, _documentId, _procedureId)
-        Execute("INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES ('Кредитор', 1, 'custom', 'creditor.name', @p0, true)", Util.ConvertLongToGuid(900102))
-        Execute("INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", _documentId, Util.ConvertLongToGuid(900102))
+        SchemaDatabase.Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", _deptorId)
+        SchemaDatabase.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES (@p0, @p1, @p2, @p3)", _manProcId, _managerId, _procedureId, _deptorId)
+        SchemaDatabase.Execute("INSERT INTO Contact (contact_id, type_id, lastname, inn) VALUES (@p0, @p1, 'ПАО Банк', '7700000001')", _creditorId, DBCommon.GetGuid(DBCommon.ContactType.Company))
+        SchemaDatabase.Execute("INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Уведомление кредитора', 'report.xsl', 'html', @p1, false, false)", _documentId, CInt(DBCommon.DocumentType.Request))
+        SchemaDatabase.Execute("INSERT INTO ActionDocument (action_id, document_id, procedure_id) VALUES (@p0, @p1, @p2)", _actionId, _documentId, _procedureId)
+        SchemaDatabase.Execute("INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES ('Кредитор', 1, 'custom', 'creditor.name', @p0, true)", Util.ConvertLongToGuid(900102))
+        SchemaDatabase.Execute("INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", _documentId, Util.ConvertLongToGuid(900102))
         ' The lookups' shared filters, which the program registers before any lookup opens; the "creditor" row's dialog is one.
         ManagerProcedureForms.LookupFilterRegistry.RegisterFilters()
     End Sub

@@ -10,7 +10,7 @@ Imports OBVEVO.WebForms.Interfaces.BrowsersExternal.FA
 Public Class FinancialAnalysisSaveTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
 
     <Fact>
     Public Sub TheSavedAnalysisReachesItsParametersAndBalances()

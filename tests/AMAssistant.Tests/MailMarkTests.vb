@@ -10,7 +10,7 @@ Imports GARTARO.MailMark.Forms
 Public Class MailMarkTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
 
     <Fact>
     Public Sub ASaveThatNamesAMarkAndChangesItsColourSavesIt()

@@ -18,12 +18,12 @@ Imports OBVEVO.UIBase
 Public Class MainWindowTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _userId As Guid = Guid.NewGuid()
     Private ReadOnly _managerId As Guid = Guid.NewGuid()
 
     Public Sub New()
-        ProcedureExportImportTests.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
+        SchemaDatabase.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
         WorkspaceState.CurrentUser = New GARTARO.Domain.User() With {.Id = _userId, .ManagerId = _managerId}
         WorkspaceState.CurrentManagerId = _managerId
     End Sub
@@ -88,8 +88,8 @@ Public Class MainWindowTests
     <Fact>
     Public Sub ATickOfTheSchedulerRunsTheNotificationCheck()
         Dim deptorId = Guid.NewGuid(), manProcId = Guid.NewGuid()
-        ProcedureExportImportTests.Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", deptorId)
-        ProcedureExportImportTests.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start, procedure_finish, closed) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, false)",
+        SchemaDatabase.Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", deptorId)
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start, procedure_finish, closed) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, false)",
                 manProcId, _managerId, DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings), deptorId, Date.Today.AddMonths(-5), Date.Today.AddDays(2))
 
         Dim window As New Thread(Sub()

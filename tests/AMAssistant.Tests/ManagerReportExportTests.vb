@@ -10,7 +10,7 @@ Imports OBVEVO.Data.BO
 Public Class ManagerReportExportTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _manProcId As Guid = Guid.NewGuid()
     Private ReadOnly _debtor As String = "Сидоров_" & Guid.NewGuid().ToString("N")
     ' Mono's application data folder (Environment.SpecialFolder.ApplicationData), where the export writes.
@@ -20,11 +20,11 @@ Public Class ManagerReportExportTests
     Public Sub New()
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _appData)
         Dim deptorId = Guid.NewGuid(), managerId = Guid.NewGuid()
-        ProcedureExportImportTests.Execute("INSERT INTO Deptor (deptor_id, name, fullname, last_name, first_name, sex, deregistred, post_index, region1, city, a_address, post_index2, region2, city2, a_address2) VALUES (@p0, @p1, @p1, 'Сидоров', 'Семён', true, false, '141400', 'Московская обл.', 'г. Химки', 'ул. Ленина, д. 5', '141400', 'Московская обл.', 'г. Химки', 'ул. Ленина, д. 5')", deptorId, _debtor)
-        ProcedureExportImportTests.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename, inn, email, c_address, default_post_address) VALUES (@p0, 'Иванов', 'Иван', 'Иванович', '771234567890', 'au@example.org', '125009, г. Москва, ул. Тверская, д. 1', 2)", managerId)
+        SchemaDatabase.Execute("INSERT INTO Deptor (deptor_id, name, fullname, last_name, first_name, sex, deregistred, post_index, region1, city, a_address, post_index2, region2, city2, a_address2) VALUES (@p0, @p1, @p1, 'Сидоров', 'Семён', true, false, '141400', 'Московская обл.', 'г. Химки', 'ул. Ленина, д. 5', '141400', 'Московская обл.', 'г. Химки', 'ул. Ленина, д. 5')", deptorId, _debtor)
+        SchemaDatabase.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename, inn, email, c_address, default_post_address) VALUES (@p0, 'Иванов', 'Иван', 'Иванович', '771234567890', 'au@example.org', '125009, г. Москва, ул. Тверская, д. 1', 2)", managerId)
         Dim courtId = Guid.NewGuid()
-        ProcedureExportImportTests.Execute("INSERT INTO Contact (contact_id, type_id, lastname) VALUES (@p0, @p1, 'Арбитражный суд Московской области')", courtId, DBCommon.GetGuid(DBCommon.ContactType.Court))
-        ProcedureExportImportTests.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, contact_id, verdict_def_id, beginFoundation, procedure_start, " &
+        SchemaDatabase.Execute("INSERT INTO Contact (contact_id, type_id, lastname) VALUES (@p0, @p1, 'Арбитражный суд Московской области')", courtId, DBCommon.GetGuid(DBCommon.ContactType.Court))
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, contact_id, verdict_def_id, beginFoundation, procedure_start, " &
                 "assigned_manager_date, procedure_finish, manager_email, appeals, measure, registry_report_data, is_iomanager) VALUES (@p0, @p1, @p2, @p3, @p4, 'А41-1234/2024', 0, @p5, @p5, @p6, 'au@example.org', '[]', '[]', '', false)",
                 _manProcId, managerId, DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization), deptorId, courtId, New Date(2024, 1, 1), New Date(2024, 7, 1))
     End Sub

@@ -14,7 +14,7 @@ Imports OBVEVO.Data
 Public Class ModulesTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
 
     Private Shared Function Probe(mode As String) As String
         Dim exe = Path.Combine(AppContext.BaseDirectory, "AMAssistant.Tests.exe")

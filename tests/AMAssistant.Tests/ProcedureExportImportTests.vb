@@ -10,7 +10,7 @@ Imports OBVEVO.Interop
 Public Class ProcedureExportImportTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _file As String = Path.Combine(Path.GetTempPath(), "procedure-" & Guid.NewGuid().ToString("N") & ".xml")
     Private ReadOnly _manProcId As Guid = Guid.NewGuid()
     Private ReadOnly _managerId As Guid = Guid.NewGuid()
@@ -19,26 +19,13 @@ Public Class ProcedureExportImportTests
     Private ReadOnly _currentClaimId As Guid = Guid.NewGuid()
     Private ReadOnly _mainClaimId As Guid = Guid.NewGuid()
 
-    Friend Shared Sub Execute(sql As String, ParamArray values As Object())
-        Using command = DB.g_Connection.CreateCommand()
-            command.CommandText = sql
-            For i = 0 To values.Length - 1
-                Dim parameter = command.CreateParameter()
-                parameter.ParameterName = "@p" & i
-                parameter.Value = values(i)
-                command.Parameters.Add(parameter)
-            Next
-            command.ExecuteNonQuery()
-        End Using
-    End Sub
-
     Public Sub New()
         Dim contactId = Guid.NewGuid()
-        Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", _deptorId)
-        Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
-        Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start) VALUES (@p0, @p1, @p2, @p3, @p4)",
+        SchemaDatabase.Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", _deptorId)
+        SchemaDatabase.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start) VALUES (@p0, @p1, @p2, @p3, @p4)",
                 _manProcId, _managerId, _procedureId, _deptorId, New Date(2024, 1, 1))
-        Execute("INSERT INTO Contact (contact_id, type_id, lastname, inn) VALUES (@p0, @p1, 'ПАО Банк', '7700000001')", contactId, DBCommon.GetGuid(DBCommon.ContactType.Company))
+        SchemaDatabase.Execute("INSERT INTO Contact (contact_id, type_id, lastname, inn) VALUES (@p0, @p1, 'ПАО Банк', '7700000001')", contactId, DBCommon.GetGuid(DBCommon.ContactType.Company))
         ' A current claim (queue 11: the first queue of the current claims) and a claim of the main registry (queue 3).
         AddClaim(_currentClaimId, 11, 0, "Кредитный договор № 7", contactId)
         AddClaim(_mainClaimId, 3, 1, "Договор поставки № 12", contactId)
@@ -46,9 +33,9 @@ Public Class ProcedureExportImportTests
 
     Private Sub AddClaim(claimId As Guid, queue As Integer, part As Integer, claim As String, contactId As Guid)
         Dim registryId = Guid.NewGuid()
-        Execute("INSERT INTO CreditorRegistry (registry_id, root_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p0, @p1, @p2, 'ПАО Банк', @p3, @p4, 1, @p5)",
+        SchemaDatabase.Execute("INSERT INTO CreditorRegistry (registry_id, root_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p0, @p1, @p2, 'ПАО Банк', @p3, @p4, 1, @p5)",
                 registryId, _manProcId, contactId, queue, part, New Date(2024, 3, 1))
-        Execute("INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim_group_id, claim, claim_sum, date_in, claim_date, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, @p0, @p4, 125000, @p5, @p5, true, 1)",
+        SchemaDatabase.Execute("INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim_group_id, claim, claim_sum, date_in, claim_date, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, @p0, @p4, 125000, @p5, @p5, true, 1)",
                 claimId, registryId, _manProcId, contactId, claim, New Date(2024, 3, 1))
     End Sub
 

@@ -14,7 +14,7 @@ Imports ManagerProcedureForms
 Public Class RegistryCommandTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _manProcId As Guid = Guid.NewGuid()
     Private ReadOnly _managerId As Guid = Guid.NewGuid()
     Private ReadOnly _deptorId As Guid = Guid.NewGuid()
@@ -40,30 +40,17 @@ Public Class RegistryCommandTests
         End Sub
     End Class
 
-    Private Shared Sub Execute(sql As String, ParamArray values As Object())
-        Using command = DB.g_Connection.CreateCommand()
-            command.CommandText = sql
-            For i = 0 To values.Length - 1
-                Dim parameter = command.CreateParameter()
-                parameter.ParameterName = "@p" & i
-                parameter.Value = values(i)
-                command.Parameters.Add(parameter)
-            Next
-            command.ExecuteNonQuery()
-        End Using
-    End Sub
-
     ''' <summary>A procedure with one included claim of the queue and part; a builder debtor when asked.</summary>
     Private Sub AddClaim(queue As Integer, part As Integer, builder As Boolean)
         Dim contactId = Guid.NewGuid()
-        Execute("INSERT INTO Deptor (deptor_id, name, category) VALUES (@p0, 'ООО Ромашка', @p1)", _deptorId, If(builder, BO.DeptorBO.BuilderCategory, ""))
-        Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
-        Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start, closed) VALUES (@p0, @p1, @p2, @p3, @p4, false)",
+        SchemaDatabase.Execute("INSERT INTO Deptor (deptor_id, name, category) VALUES (@p0, 'ООО Ромашка', @p1)", _deptorId, If(builder, BO.DeptorBO.BuilderCategory, ""))
+        SchemaDatabase.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start, closed) VALUES (@p0, @p1, @p2, @p3, @p4, false)",
                 _manProcId, _managerId, _procedureId, _deptorId, New Date(2024, 1, 1))
-        Execute("INSERT INTO Contact (contact_id, type_id, lastname, inn) VALUES (@p0, @p1, 'ПАО Банк', '7700000001')", contactId, DBCommon.GetGuid(DBCommon.ContactType.Company))
-        Execute("INSERT INTO CreditorRegistry (registry_id, root_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p0, @p1, @p2, 'ПАО Банк', @p3, @p4, 1, @p5)",
+        SchemaDatabase.Execute("INSERT INTO Contact (contact_id, type_id, lastname, inn) VALUES (@p0, @p1, 'ПАО Банк', '7700000001')", contactId, DBCommon.GetGuid(DBCommon.ContactType.Company))
+        SchemaDatabase.Execute("INSERT INTO CreditorRegistry (registry_id, root_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p0, @p1, @p2, 'ПАО Банк', @p3, @p4, 1, @p5)",
                 _registryId, _manProcId, contactId, queue, part, New Date(2024, 3, 1))
-        Execute("INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim, claim_sum, date_in, include, status, is_archive, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, 'Кредитный договор № 7', 125000, @p4, true, 0, false, 1)",
+        SchemaDatabase.Execute("INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim, claim_sum, date_in, include, status, is_archive, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, 'Кредитный договор № 7', 125000, @p4, true, 0, false, 1)",
                 _claimId, _registryId, _manProcId, contactId, New Date(2024, 3, 1))
     End Sub
 

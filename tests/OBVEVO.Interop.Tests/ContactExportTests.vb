@@ -11,7 +11,7 @@ Imports OBVEVO.Interop
 Public Class ContactExportTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _file As String = Path.Combine(Path.GetTempPath(), "contacts-" & Guid.NewGuid().ToString("N") & ".xml")
 
     Private Shared Sub AddContact(type As DBCommon.ContactType, lastname As String, firstname As String, middlename As String, city As String)

@@ -12,7 +12,7 @@ Public Class ContactImportFrom1CTests
     Implements IDisposable
 
     Private Const Titles As String = "Software\1C\1Cv7\7.7\Titles"
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "contacts1c-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()

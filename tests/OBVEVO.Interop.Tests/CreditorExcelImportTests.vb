@@ -11,7 +11,7 @@ Imports XL = Microsoft.Office.Interop.Excel
 Public Class CreditorExcelImportTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _file As String = Path.Combine(Path.GetTempPath(), "register-" & Guid.NewGuid().ToString("N") & ".xlsx")
 
     Private Sub WriteSheet(ParamArray rows As Object()())

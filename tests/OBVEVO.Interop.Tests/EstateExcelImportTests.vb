@@ -10,7 +10,7 @@ Imports XL = Microsoft.Office.Interop.Excel
 Public Class EstateExcelImportTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _file As String = Path.Combine(Path.GetTempPath(), "estate-" & Guid.NewGuid().ToString("N") & ".xlsx")
 
     Private Sub WriteSheet(ParamArray rows As Object()())

@@ -13,21 +13,8 @@ Public Class EstateImport1CTests
     Implements IDisposable
 
     Private Const Titles As String = "Software\1C\1Cv7\7.7\Titles"
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "estate1c-" & Guid.NewGuid().ToString("N"))
-
-    Private Shared Sub Execute(sql As String, ParamArray values As Object())
-        Using command = DB.g_Connection.CreateCommand()
-            command.CommandText = sql
-            For i = 0 To values.Length - 1
-                Dim parameter = command.CreateParameter()
-                parameter.ParameterName = "@p" & i
-                parameter.Value = values(i)
-                command.Parameters.Add(parameter)
-            Next
-            command.ExecuteNonQuery()
-        End Using
-    End Sub
 
     Public Sub New()
         Directory.CreateDirectory(_folder)
@@ -48,12 +35,12 @@ Public Class EstateImport1CTests
     ''' <summary>A debtor's procedure, the debtor's bank (BIK and correspondent account as the import matches them) and its account there.</summary>
     Private Shared Function NewProcedureWithBank() As Guid
         Dim manProcId = Guid.NewGuid(), deptorId = Guid.NewGuid(), bankId = Guid.NewGuid()
-        Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", deptorId)
-        Execute("INSERT INTO ManagerProcedure (manproc_id, deptor_id, procedure_start) VALUES (@p0, @p1, @p2)", manProcId, deptorId, #1/1/2024#)
-        Execute("INSERT INTO Contact (contact_id, type_id, lastname, firstname, middlename) VALUES (@p0, @p1, 'ПАО Банк', '044525225', '30101810400000000225')",
+        SchemaDatabase.Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", deptorId)
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, deptor_id, procedure_start) VALUES (@p0, @p1, @p2)", manProcId, deptorId, #1/1/2024#)
+        SchemaDatabase.Execute("INSERT INTO Contact (contact_id, type_id, lastname, firstname, middlename) VALUES (@p0, @p1, 'ПАО Банк', '044525225', '30101810400000000225')",
                 bankId, DBCommon.GetGuid(DBCommon.ContactType.Bank))
-        Execute("INSERT INTO DeptorContacts (deptor_id, contact_id) VALUES (@p0, @p1)", deptorId, bankId)
-        Execute("INSERT INTO DeptorAccount (deptor_account_id, deptor_id, account_contact_id, account, is_close) VALUES (@p0, @p1, @p2, '40702810000000000001', false)",
+        SchemaDatabase.Execute("INSERT INTO DeptorContacts (deptor_id, contact_id) VALUES (@p0, @p1)", deptorId, bankId)
+        SchemaDatabase.Execute("INSERT INTO DeptorAccount (deptor_account_id, deptor_id, account_contact_id, account, is_close) VALUES (@p0, @p1, @p2, '40702810000000000001', false)",
                 Guid.NewGuid(), deptorId, bankId)
         Return manProcId
     End Function

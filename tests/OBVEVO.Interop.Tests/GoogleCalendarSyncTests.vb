@@ -8,7 +8,7 @@ Imports OBVEVO.Data
 Public Class GoogleCalendarSyncTests
     <Fact>
     Public Sub SyncOfAUserNotSignedInEndsAsCancelled()
-        Using database As New InteropDatabase()
+        Using database As New SchemaDatabase()
             Dim userId = Guid.NewGuid()
             Using command = DB.g_Connection.CreateCommand()
                 command.CommandText = "INSERT INTO UserList (user_id) VALUES (@id)"

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Text
-Imports Npgsql
 Imports OBVEVO.Common
 Imports OBVEVO.Data
 Imports OBVEVO.Reports
@@ -10,18 +9,12 @@ Imports OBVEVO.Reports
 
 ''' <summary>
 ''' A procedure in competitive proceedings with one creditor's claim in the first queue, an item of
-''' its estate and a member of its team, in a database made from Schema/ama-pg.sql (server as in
-''' GenerationTests), opened through the program's settings file.
+''' its estate and a member of its team, in a database made from the schema.
 ''' </summary>
 Public Class RegistryAndEstateTests
     Implements IDisposable
 
-    Private ReadOnly _host As String = Env("AMA_TEST_PGHOST", "localhost")
-    Private ReadOnly _port As String = Env("AMA_TEST_PGPORT", "5432")
-    Private ReadOnly _user As String = Env("AMA_TEST_PGUSER", "postgres")
-    Private ReadOnly _password As String = Env("AMA_TEST_PGPASSWORD", "postgres")
-    Private ReadOnly _appData As String = Path.Combine(Path.GetTempPath(), "ama-reports-tests-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly _database As String = "ama_test_" & Guid.NewGuid().ToString("N")
+    Private ReadOnly _database As New SchemaDatabase()
 
     Private ReadOnly _manProcId As Guid = Guid.NewGuid()
     Private ReadOnly _managerId As Guid = Guid.NewGuid()
@@ -30,67 +23,30 @@ Public Class RegistryAndEstateTests
     Private ReadOnly _creditorId As Guid = Guid.NewGuid()
     Private ReadOnly _claimDate As New Date(2024, 3, 1)
 
-    Private Shared Function Env(name As String, defaultValue As String) As String
-        Dim value = Environment.GetEnvironmentVariable(name)
-        Return If(String.IsNullOrEmpty(value), defaultValue, value)
-    End Function
-
-    Private Function ConnectionString(database As String) As String
-        Return New NpgsqlConnectionStringBuilder() With {.Host = _host, .Port = Integer.Parse(_port), .Username = _user, .Password = _password, .Database = database, .Pooling = False}.ToString()
-    End Function
-
-    Private Sub Execute(database As String, sql As String, ParamArray values As Object())
-        Using connection As New NpgsqlConnection(ConnectionString(database))
-            connection.Open()
-            Using command As New NpgsqlCommand(sql, connection)
-                For i As Integer = 0 To values.Length - 1
-                    command.Parameters.AddWithValue("p" & i, values(i))
-                Next
-                command.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
     Public Sub New()
-        Execute("postgres", "CREATE DATABASE " & _database)
-        Execute(_database, File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")))
-        Execute(_database, "INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО ""Ромашка""')", _deptorId)
-        Execute(_database, "INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
-        Execute(_database, "INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start) VALUES (@p0, @p1, @p2, @p3, @p4)",
+        SchemaDatabase.Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО ""Ромашка""')", _deptorId)
+        SchemaDatabase.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start) VALUES (@p0, @p1, @p2, @p3, @p4)",
                 _manProcId, _managerId, _procedureId, _deptorId, New Date(2024, 1, 1))
-        Execute(_database, "INSERT INTO Contact (contact_id, lastname, inn) VALUES (@p0, 'ПАО Банк', '7700000001')", _creditorId)
+        SchemaDatabase.Execute("INSERT INTO Contact (contact_id, lastname, inn) VALUES (@p0, 'ПАО Банк', '7700000001')", _creditorId)
         Dim registryId = Guid.NewGuid()
         Dim claimId = Guid.NewGuid()
-        Execute(_database, "INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p1, @p2, 'ПАО Банк', 1, 0, 1, @p3)",
+        SchemaDatabase.Execute("INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p1, @p2, 'ПАО Банк', 1, 0, 1, @p3)",
                 registryId, _manProcId, _creditorId, _claimDate)
-        Execute(_database, "INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim_group_id, claim, claim_sum, date_in, claim_date, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, @p0, 'Кредитный договор № 7', 125000, @p4, @p4, true, 1)",
+        SchemaDatabase.Execute("INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim_group_id, claim, claim_sum, date_in, claim_date, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, @p0, 'Кредитный договор № 7', 125000, @p4, @p4, true, 1)",
                 claimId, registryId, _manProcId, _creditorId, _claimDate)
-
-        Dim folder = Path.Combine(_appData, "EvvoTo", "AMA")
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "settings.config"),
-            "<?xml version=""1.0"" encoding=""utf-8""?><settings>" &
-            "<DBTYPE>PG</DBTYPE><DBSERVER>" & _host & "</DBSERVER><DBPORT>" & _port & "</DBPORT>" &
-            "<DBNAME>" & _database & "</DBNAME><DBUSER>" & _user & "</DBUSER>" &
-            "<DBPASSWORD>" & _password & "</DBPASSWORD><SSL>False</SSL></settings>")
-        Environment.SetEnvironmentVariable("APPDATA", _appData)
-        Settings.Instance.Reload()
-        DB.CloseDatabaseConnection()
-        Assert.True(DB.OpenDatabaseConnectionBySettingsConfig(False))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        DB.CloseDatabaseConnection()
-        Execute("postgres", "DROP DATABASE IF EXISTS " & _database & " WITH (FORCE)")
-        If Directory.Exists(_appData) Then Directory.Delete(_appData, True)
+        _database.Dispose()
     End Sub
 
     <Fact>
     Public Sub RegistryGeneratorListsTheClaimOfTheFirstQueue()
         Dim documentId = Util.ConvertLongToGuid(206)
-        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Реестр', 'registry.xslt', 'html', 1, false, false)", documentId)
-        Execute(_database, "INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES ('Первая очередь', 1, 'preconstructed', 'REGISTRYNEW.FIRSTQUEUECLAIM', @p0, true)", Util.ConvertLongToGuid(900101))
-        Execute(_database, "INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", documentId, Util.ConvertLongToGuid(900101))
+        SchemaDatabase.Execute("INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Реестр', 'registry.xslt', 'html', 1, false, false)", documentId)
+        SchemaDatabase.Execute("INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES ('Первая очередь', 1, 'preconstructed', 'REGISTRYNEW.FIRSTQUEUECLAIM', @p0, true)", Util.ConvertLongToGuid(900101))
+        SchemaDatabase.Execute("INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", documentId, Util.ConvertLongToGuid(900101))
         Dim templates = Path.Combine(AppContext.BaseDirectory, "xslt")
         Directory.CreateDirectory(templates)
         File.WriteAllText(Path.Combine(templates, "registry.xslt"),
@@ -109,14 +65,14 @@ Public Class RegistryAndEstateTests
 
     <Fact>
     Public Sub WordTemplateMakesTheEstateElementByItsKeyAndItListsTheItems()
-        Execute(_database, "INSERT INTO ItemList (item_id, manproc_id, group_id, name, made_year, item_exclude, item_sold) VALUES (@p0, @p1, @p2, 'Экскаватор ЭО-2621', 2012, false, false)",
+        SchemaDatabase.Execute("INSERT INTO ItemList (item_id, manproc_id, group_id, name, made_year, item_exclude, item_sold) VALUES (@p0, @p1, @p2, 'Экскаватор ЭО-2621', 2012, false, false)",
                 Guid.NewGuid(), _manProcId, DBCommon.GetGuid(DBCommon.SystemItemGroups.Equipment))
         ' A Word template of the examples whose element keys the document row holds (as after a scan).
         Dim documentId = Util.ConvertLongToGuid(900201)
         Dim template = Encoding.UTF8.GetBytes("estate template")
         Directory.CreateDirectory(Settings.Instance.UserTemplateExampleFolder)
         File.WriteAllBytes(Path.Combine(Settings.Instance.UserTemplateExampleFolder, "estate.docx"), template)
-        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank, checksumm, elems, fields) VALUES (@p0, 'Справка', 'estate.docx', 'word', 1, false, false, @p1, @p2, @p3)",
+        SchemaDatabase.Execute("INSERT INTO Document (document_id, name, template, extend, type, custom, onblank, checksumm, elems, fields) VALUES (@p0, 'Справка', 'estate.docx', 'word', 1, false, false, @p1, @p2, @p3)",
                 documentId, Util.MD5SUM(template), Util.Array2String(New ArrayList From {"ИМУЩЕСТВО"}), Util.Array2String(New ArrayList()))
 
         Dim gen As New DocumentGenerator(documentId, _manProcId, _managerId, _procedureId, _deptorId, Guid.Empty, Guid.Empty, False, False)
@@ -133,12 +89,12 @@ Public Class RegistryAndEstateTests
     <Fact>
     Public Sub PremisesRegistryShowsTheBuildingWithItsClaim()
         Dim buildingId = Guid.NewGuid()
-        Execute(_database, "INSERT INTO Building (building_id, manproc_id, name, number, address, fulladdress) VALUES (@p0, @p1, 'Дом 1', 3, 'ул. Садовая, 5', 'г. Тверь, ул. Садовая, 5')", buildingId, _manProcId)
+        SchemaDatabase.Execute("INSERT INTO Building (building_id, manproc_id, name, number, address, fulladdress) VALUES (@p0, @p1, 'Дом 1', 3, 'ул. Садовая, 5', 'г. Тверь, ул. Садовая, 5')", buildingId, _manProcId)
         Dim registryId = Guid.NewGuid()
         Dim claimId = Guid.NewGuid()
-        Execute(_database, "INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in, building_id) VALUES (@p0, @p1, @p2, 'ПАО Банк', 100, 0, 1, @p3, @p4)",
+        SchemaDatabase.Execute("INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in, building_id) VALUES (@p0, @p1, @p2, 'ПАО Банк', 100, 0, 1, @p3, @p4)",
                 registryId, _manProcId, _creditorId, _claimDate, buildingId)
-        Execute(_database, "INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim, building_id, building_info, building_sum, building_rest, date_in, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, 'Договор участия № 12', @p4, 'кв. 45', 3500000, 500000, @p5, true, 1)",
+        SchemaDatabase.Execute("INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim, building_id, building_info, building_sum, building_rest, date_in, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, 'Договор участия № 12', @p4, 'кв. 45', 3500000, 500000, @p5, true, 1)",
                 claimId, registryId, _manProcId, _creditorId, buildingId, _claimDate)
         Dim context As New RegistryBuildingsContext(_manProcId, New Date(2024, 6, 1), False, Nothing)
 
@@ -156,7 +112,7 @@ Public Class RegistryAndEstateTests
 
     <Fact>
     Public Sub TeamCostsAccrueUpToTheDateAskedOnly()
-        Execute(_database, "INSERT INTO ManagerProcedureTeam (team_id, manproc_id, category_id, amount, regularity, starting_date, expiration_type, expiration_date) VALUES (@p0, @p1, @p2, 3000, 1, @p3, 0, @p4)",
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedureTeam (team_id, manproc_id, category_id, amount, regularity, starting_date, expiration_type, expiration_date) VALUES (@p0, @p1, @p2, 3000, 1, @p3, 0, @p4)",
                 Guid.NewGuid(), _manProcId, Guid.Empty, New Date(2024, 2, 1), New Date(2024, 12, 31))
         Dim procedure = Data.BO.ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
 
@@ -168,21 +124,21 @@ Public Class RegistryAndEstateTests
     <Fact>
     Public Sub FictitiousBankruptcyConclusionWeighsTheCurrentLiquidityOfTheFirstAndLastBalance()
         Dim documentId = Settings.FICTBANKRUPT
-        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Заключение', 'fb.xslt', 'html', 1, false, false)", documentId)
+        SchemaDatabase.Execute("INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Заключение', 'fb.xslt', 'html', 1, false, false)", documentId)
         Dim names = {"FICTBANKRUPT.KCURL.BEGIN", "FICTBANKRUPT.KCURL.END", "FICTBANKRUPT.KCURL.CONCLUSION", "FICTBANKRUPT.KCURL.RATE.DESC"}
         For i As Integer = 0 To names.Length - 1
-            Execute(_database, "INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES (@p0, 1, 'preconstructed', @p0, @p1, true)", names(i), Util.ConvertLongToGuid(900301 + i))
-            Execute(_database, "INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", documentId, Util.ConvertLongToGuid(900301 + i))
+            SchemaDatabase.Execute("INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES (@p0, 1, 'preconstructed', @p0, @p1, true)", names(i), Util.ConvertLongToGuid(900301 + i))
+            SchemaDatabase.Execute("INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", documentId, Util.ConvertLongToGuid(900301 + i))
         Next
         Directory.CreateDirectory(Path.Combine(AppContext.BaseDirectory, "xslt"))
         File.WriteAllText(Path.Combine(AppContext.BaseDirectory, "xslt", "fb.xslt"),
             "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""><xsl:template match=""/parameters""><html><body><xsl:copy-of select="".""/></body></html></xsl:template></xsl:stylesheet>", Encoding.UTF8)
         Dim finanalizId = Guid.NewGuid()
-        Execute(_database, "INSERT INTO Finanaliz (finanaliz_id, manproc_id, active, unit) VALUES (@p0, @p1, true, 'руб.')", finanalizId, _manProcId)
+        SchemaDatabase.Execute("INSERT INTO Finanaliz (finanaliz_id, manproc_id, active, unit) VALUES (@p0, @p1, true, 'руб.')", finanalizId, _manProcId)
         ' Quick assets over current obligations: 50 / 100 at the first balance, 300 / 200 at the last.
-        Execute(_database, "INSERT INTO FinanalizDataNb (data_id, finanaliz_id, date_pick, cr90, lease, b1230, b1510) VALUES (@p0, @p1, @p2, '0', '0', 50, 100), (@p3, @p1, @p4, '0', '0', 300, 200)",
+        SchemaDatabase.Execute("INSERT INTO FinanalizDataNb (data_id, finanaliz_id, date_pick, cr90, lease, b1230, b1510) VALUES (@p0, @p1, @p2, '0', '0', 50, 100), (@p3, @p1, @p4, '0', '0', 300, 200)",
                 Guid.NewGuid(), finanalizId, New Date(2023, 1, 1), Guid.NewGuid(), New Date(2024, 1, 1))
-        Execute(_database, "DO $$ DECLARE c text; BEGIN FOR c IN SELECT column_name FROM information_schema.columns WHERE table_name = 'finanalizdatanb' AND data_type IN ('numeric', 'double precision') LOOP " &
+        SchemaDatabase.Execute("DO $$ DECLARE c text; BEGIN FOR c IN SELECT column_name FROM information_schema.columns WHERE table_name = 'finanalizdatanb' AND data_type IN ('numeric', 'double precision') LOOP " &
                 "EXECUTE format('UPDATE FinanalizDataNb SET %I = 0 WHERE %I IS NULL', c, c); END LOOP; END $$")
 
         Dim gen As New FBGenerator(_manProcId, _managerId, _procedureId, _deptorId, finanalizId)
@@ -199,20 +155,20 @@ Public Class RegistryAndEstateTests
     <Fact>
     Public Sub ExternalManagementPlanChargesTheRefinancingRateOnTheThirdQueueForThirteenMonths()
         Dim documentId = Settings.VUPLAN
-        Execute(_database, "INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'План', 'vu.xslt', 'html', 1, false, false)", documentId)
-        Execute(_database, "INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES ('Проценты', 1, 'preconstructed', 'VUPLAN.PENALTIES', @p0, true)", Util.ConvertLongToGuid(900321))
-        Execute(_database, "INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", documentId, Util.ConvertLongToGuid(900321))
+        SchemaDatabase.Execute("INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'План', 'vu.xslt', 'html', 1, false, false)", documentId)
+        SchemaDatabase.Execute("INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES ('Проценты', 1, 'preconstructed', 'VUPLAN.PENALTIES', @p0, true)", Util.ConvertLongToGuid(900321))
+        SchemaDatabase.Execute("INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", documentId, Util.ConvertLongToGuid(900321))
         Directory.CreateDirectory(Path.Combine(AppContext.BaseDirectory, "xslt"))
         File.WriteAllText(Path.Combine(AppContext.BaseDirectory, "xslt", "vu.xslt"),
             "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""><xsl:template match=""/parameters""><html><body><xsl:copy-of select="".""/></body></html></xsl:template></xsl:stylesheet>", Encoding.UTF8)
         Dim finanalizId = Guid.NewGuid()
-        Execute(_database, "INSERT INTO Finanaliz (finanaliz_id, manproc_id, active, unit, refinancing_rate) VALUES (@p0, @p1, true, 'руб.', 0.08)", finanalizId, _manProcId)
-        Execute(_database, "INSERT INTO FinanalizDataNb (data_id, finanaliz_id, date_pick) VALUES (@p0, @p1, @p2)", Guid.NewGuid(), finanalizId, New Date(2024, 1, 1))
+        SchemaDatabase.Execute("INSERT INTO Finanaliz (finanaliz_id, manproc_id, active, unit, refinancing_rate) VALUES (@p0, @p1, true, 'руб.', 0.08)", finanalizId, _manProcId)
+        SchemaDatabase.Execute("INSERT INTO FinanalizDataNb (data_id, finanaliz_id, date_pick) VALUES (@p0, @p1, @p2)", Guid.NewGuid(), finanalizId, New Date(2024, 1, 1))
         Dim registryId = Guid.NewGuid()
         Dim claimId = Guid.NewGuid()
-        Execute(_database, "INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p1, @p2, 'ПАО Банк', 3, 4, 2, @p3)",
+        SchemaDatabase.Execute("INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p1, @p2, 'ПАО Банк', 3, 4, 2, @p3)",
                 registryId, _manProcId, _creditorId, _claimDate)
-        Execute(_database, "INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim, claim_sum, date_in, claim_date, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, 'Поставка', 100000, @p4, @p4, true, 1)",
+        SchemaDatabase.Execute("INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim, claim_sum, date_in, claim_date, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, 'Поставка', 100000, @p4, @p4, true, 1)",
                 claimId, registryId, _manProcId, _creditorId, _claimDate)
 
         Dim gen As New VUGenerator(_manProcId, _managerId, _procedureId, _deptorId, finanalizId)

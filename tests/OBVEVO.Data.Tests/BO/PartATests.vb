@@ -1,5 +1,4 @@
 Imports System.IO
-Imports Npgsql
 Imports OBVEVO.Common
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
@@ -14,51 +13,9 @@ Imports OBVEVO.Domain.Logs
 Public Class PartATests
     Implements IDisposable
 
-    Private ReadOnly _database As String = "ama_test_" & Guid.NewGuid().ToString("N")
     Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "ama-bo-a-" & Guid.NewGuid().ToString("N"))
-
-    Private Shared Function Env(name As String, defaultValue As String) As String
-        Dim value = Environment.GetEnvironmentVariable(name)
-        Return If(String.IsNullOrEmpty(value), defaultValue, value)
-    End Function
-
-    Private Shared Function ConnectionString(database As String) As String
-        Return New NpgsqlConnectionStringBuilder() With {.Host = Env("AMA_TEST_PGHOST", "localhost"), .Port = Integer.Parse(Env("AMA_TEST_PGPORT", "5432")),
-            .Username = Env("AMA_TEST_PGUSER", "postgres"), .Password = Env("AMA_TEST_PGPASSWORD", "postgres"), .Database = database, .Pooling = False}.ToString()
-    End Function
-
-    Public Sub New()
-        Using server As New NpgsqlConnection(ConnectionString("postgres"))
-            server.Open()
-            Using command As New NpgsqlCommand("CREATE DATABASE " & _database, server)
-                command.ExecuteNonQuery()
-            End Using
-        End Using
-        DB.g_Connection = New NpgsqlConnection(ConnectionString(_database))
-        DB.g_Connection.Open()
-        Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")))
-        ' The file store root comes from the program's settings file (FMPATH).
-        Dim settingsFolder = Path.Combine(_folder, "appdata", "EvvoTo", "AMA")
-        Directory.CreateDirectory(settingsFolder)
-        File.WriteAllText(Path.Combine(settingsFolder, "settings.config"),
-            "<?xml version=""1.0"" encoding=""utf-8""?><settings><DBTYPE>PG</DBTYPE><FMPATH>" & Path.Combine(_folder, "fm") & "</FMPATH></settings>")
-        Environment.SetEnvironmentVariable("APPDATA", Path.Combine(_folder, "appdata"))
-        Settings.Instance.Reload()
-    End Sub
-
-    Private Shared Sub Execute(sql As String)
-        Using command = DB.g_Connection.CreateCommand()
-            command.CommandText = sql
-            command.ExecuteNonQuery()
-        End Using
-    End Sub
-
-    Private Shared Function Scalar(sql As String) As Object
-        Using command = DB.g_Connection.CreateCommand()
-            command.CommandText = sql
-            Return command.ExecuteScalar()
-        End Using
-    End Function
+    ' The file store root comes from the program's settings file (FMPATH).
+    Private ReadOnly _database As New SchemaDatabase("<FMPATH>" & Path.Combine(_folder, "fm") & "</FMPATH>")
 
     Private Shared Function NewManager(lastName As String, firstName As String, middleName As String) As Guid
         Dim ds As New ManagerDS()
@@ -191,8 +148,8 @@ Public Class PartATests
         Dim managerId = NewManager("Петров", "Пётр", "Петрович")
         Dim source = NewProcedure(managerId, "ООО ""Ромашка""", DBCommon.ManagerProcedureType.ObservationNew)
         Dim registryId = Guid.NewGuid()
-        Execute("INSERT INTO CreditorRegistry (registry_id, manproc_id) VALUES ('" & registryId.ToString() & "', '" & source.manproc_id.ToString() & "')")
-        Execute("INSERT INTO CreditorClaim (claim_id, manproc_id, registry_id, claim_sum) VALUES ('" & Guid.NewGuid().ToString() & "', '" & source.manproc_id.ToString() & "', '" & registryId.ToString() & "', 1500)")
+        SchemaDatabase.Execute("INSERT INTO CreditorRegistry (registry_id, manproc_id) VALUES (@p0, @p1)", registryId, source.manproc_id)
+        SchemaDatabase.Execute("INSERT INTO CreditorClaim (claim_id, manproc_id, registry_id, claim_sum) VALUES (@p0, @p1, @p2, 1500)", Guid.NewGuid(), source.manproc_id, registryId)
 
         Dim moved = ManagerProcedureBO.Move(managerId, source.procedure_id, source.deptor_id, DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew))
         ManagerProcedureBO.DuplicateRelated(source.manproc_id, moved.manproc_id, moved)
@@ -201,13 +158,13 @@ Public Class PartATests
         Dim copied = CreditorClaimBO.GetAllByManProcId(moved.manproc_id).CreditorClaim.Single()
         Assert.Equal(1500D, copied.claim_sum)
         Assert.NotEqual(registryId, copied.registry_id)
-        Assert.Equal(moved.manproc_id, Scalar("SELECT manproc_id FROM CreditorRegistry WHERE registry_id = '" & copied.registry_id.ToString() & "'"))
+        Assert.Equal(moved.manproc_id, SchemaDatabase.Scalar("SELECT manproc_id FROM CreditorRegistry WHERE registry_id = @p0", copied.registry_id))
 
         ManagerProcedureBO.CascadeDelete(managerId, source.procedure_id, source.deptor_id)
 
         Assert.Empty(ManagerProcedureBO.GetByManProcId(source.manproc_id).ManagerProcedure)
         Assert.Empty(CreditorClaimBO.GetAllByManProcId(source.manproc_id).CreditorClaim)
-        Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM CreditorRegistry WHERE manproc_id = '" & source.manproc_id.ToString() & "'"))
+        Assert.Equal(0L, SchemaDatabase.Scalar("SELECT COUNT(*) FROM CreditorRegistry WHERE manproc_id = @p0", source.manproc_id))
         Assert.Single(CreditorClaimBO.GetAllByManProcId(moved.manproc_id).CreditorClaim)
     End Sub
 
@@ -218,10 +175,10 @@ Public Class PartATests
         Dim calendarDays = Guid.NewGuid()
         Dim workDays = Guid.NewGuid()
         ' The procedure starts on Friday 1 March 2024.
-        Execute("INSERT INTO ActionList (action_id, procedure_id, name, deadline, from_date, skip_months, skip_days, work_days, priority) VALUES " &
-                "('" & calendarDays.ToString() & "', '" & procedure.procedure_id.ToString() & "', 'Публикация', 1, 'procedure_start', '1', 10, 'false', 1), " &
-                "('" & workDays.ToString() & "', '" & procedure.procedure_id.ToString() & "', 'Уведомление', 1, 'procedure_start', '0', 3, 'true', 2)")
-        Execute("INSERT INTO ActionStatus (action_id, manproc_id, deadline_modified, planned_date) VALUES ('" & workDays.ToString() & "', '" & procedure.manproc_id.ToString() & "', false, '2024-03-20')")
+        SchemaDatabase.Execute("INSERT INTO ActionList (action_id, procedure_id, name, deadline, from_date, skip_months, skip_days, work_days, priority) VALUES " &
+                "(@p0, @p1, 'Публикация', 1, 'procedure_start', '1', 10, 'false', 1), (@p2, @p1, 'Уведомление', 1, 'procedure_start', '0', 3, 'true', 2)",
+                calendarDays, procedure.procedure_id, workDays)
+        SchemaDatabase.Execute("INSERT INTO ActionStatus (action_id, manproc_id, deadline_modified, planned_date) VALUES (@p0, @p1, false, '2024-03-20')", workDays, procedure.manproc_id)
 
         Dim actions = ViewMngProcActionBO.GetById(managerId, procedure.procedure_id, procedure.deptor_id).ViewMngProcAction
         Dim description As String = Nothing
@@ -230,7 +187,7 @@ Public Class PartATests
         Dim notice = ViewMngProcActionBO.GetOneById(managerId, procedure.procedure_id, procedure.deptor_id, workDays).ViewMngProcAction.Single()
         Assert.Equal("06.03.2024", ViewMngProcActionBO.GetActionDeadline(notice, procedure, description))
 
-        Execute("UPDATE ActionStatus SET deadline_modified = true WHERE action_id = '" & workDays.ToString() & "'")
+        SchemaDatabase.Execute("UPDATE ActionStatus SET deadline_modified = true WHERE action_id = @p0", workDays)
         notice = ViewMngProcActionBO.GetOneById(managerId, procedure.procedure_id, procedure.deptor_id, workDays).ViewMngProcAction.Single()
         Assert.Equal("20.03.2024", ViewMngProcActionBO.GetActionDeadline(notice, procedure, description))
         Assert.Equal("06.03.2024", ViewMngProcActionBO.GetDeadlineAuto(notice, procedure))
@@ -295,13 +252,7 @@ Public Class PartATests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        DB.CloseDatabaseConnection()
-        Using server As New NpgsqlConnection(ConnectionString("postgres"))
-            server.Open()
-            Using command As New NpgsqlCommand("DROP DATABASE IF EXISTS " & _database & " WITH (FORCE)", server)
-                command.ExecuteNonQuery()
-            End Using
-        End Using
+        _database.Dispose()
         If Directory.Exists(_folder) Then Directory.Delete(_folder, True)
     End Sub
 End Class

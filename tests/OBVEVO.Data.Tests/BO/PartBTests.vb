@@ -1,5 +1,3 @@
-Imports System.IO
-Imports Npgsql
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 
@@ -10,36 +8,14 @@ Imports OBVEVO.Data.BO
 Public Class PartBTests
     Implements IDisposable
 
-    Private ReadOnly _database As String = "ama_test_" & Guid.NewGuid().ToString("N")
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _manProcId As Guid = Guid.NewGuid()
     Private ReadOnly _deptorId As Guid = Guid.NewGuid()
 
-    Private Shared Function ConnectionString(database As String) As String
-        Dim env = Function(name As String, value As String) If(String.IsNullOrEmpty(Environment.GetEnvironmentVariable(name)), value, Environment.GetEnvironmentVariable(name))
-        Return New NpgsqlConnectionStringBuilder() With {.Host = env("AMA_TEST_PGHOST", "localhost"), .Port = Integer.Parse(env("AMA_TEST_PGPORT", "5432")),
-            .Username = env("AMA_TEST_PGUSER", "postgres"), .Password = env("AMA_TEST_PGPASSWORD", "postgres"), .Database = database, .Pooling = False}.ToString()
-    End Function
-
     Public Sub New()
-        Using server As New NpgsqlConnection(ConnectionString("postgres"))
-            server.Open()
-            Using command As New NpgsqlCommand("CREATE DATABASE " & _database, server)
-                command.ExecuteNonQuery()
-            End Using
-        End Using
-        DB.g_Connection = New NpgsqlConnection(ConnectionString(_database))
-        DB.g_Connection.Open()
-        Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")))
-        Execute(String.Format("INSERT INTO Deptor (deptor_id, name, category) VALUES ('{0}', 'ООО ""Ромашка""', 'Юридическое лицо'); " &
-            "INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, closed) VALUES ('{1}', '{2}', '{3}', '{0}', false)",
-            _deptorId, _manProcId, Guid.NewGuid(), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)))
-    End Sub
-
-    Private Sub Execute(sql As String)
-        Using command = DB.g_Connection.CreateCommand()
-            command.CommandText = sql
-            command.ExecuteNonQuery()
-        End Using
+        SchemaDatabase.Execute("INSERT INTO Deptor (deptor_id, name, category) VALUES (@p0, 'ООО ""Ромашка""', 'Юридическое лицо')", _deptorId)
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, closed) VALUES (@p0, @p1, @p2, @p3, false)",
+            _manProcId, Guid.NewGuid(), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), _deptorId)
     End Sub
 
     ''' <summary>A creditor entry in a queue and part with one claim, saved together as the registry import does.</summary>
@@ -85,7 +61,7 @@ Public Class PartBTests
         AddClaim("Сокредитор 2", 3, 2, 500D, day, group)
         AddClaim("Поздний", 3, 2, 9000D, day.AddMonths(2))
         Dim worker = AddClaim("Работник", 2, 1, 200D, day)
-        Execute(String.Format("UPDATE CreditorClaim SET status = 1 WHERE claim_id = '{0}'", worker.claim_id))
+        SchemaDatabase.Execute("UPDATE CreditorClaim SET status = 1 WHERE claim_id = @p0", worker.claim_id)
         AddRepayment(worker.claim_id, 50D, day.AddDays(5))
         AddRepayment(bank.claim_id, 250D, day.AddDays(10))
 
@@ -129,7 +105,7 @@ Public Class PartBTests
         Assert.Equal(2, all.CreditorClaimHistory.Count)
         Assert.Equal(600D, RegistryTotalsCalculator.GetRestSumByHistoryId(all.CreditorClaimHistory, {claim}, day.AddDays(1), day.AddDays(1), history.hist_id))
 
-        Execute(String.Format("UPDATE CreditorClaim SET exclude_date = '2024-04-01' WHERE claim_id = '{0}'", claim.claim_id))
+        SchemaDatabase.Execute("UPDATE CreditorClaim SET exclude_date = '2024-04-01' WHERE claim_id = @p0", claim.claim_id)
         Dim calculator As New RegistryTotalsCalculator(New RegistryTotalsArgs(_manProcId, Nothing))
         Assert.Equal(1000D, calculator.TotalSumClaim(3, 2, New Date(2024, 3, 15)))
         Assert.Equal(0D, calculator.TotalSumClaim(3, 2, New Date(2024, 4, 15)))
@@ -155,7 +131,7 @@ Public Class PartBTests
     <Fact>
     Public Sub DebtorAccountsComeWithTheirBankAndTheMainOneIsFound()
         Dim bankId = Guid.NewGuid()
-        Execute(String.Format("INSERT INTO Contact (contact_id, lastname, shortname, inn, bank_bik) VALUES ('{0}', 'Публичное акционерное общество Банк', 'ПАО Банк', '7707083893', '044525225')", bankId))
+        SchemaDatabase.Execute("INSERT INTO Contact (contact_id, lastname, shortname, inn, bank_bik) VALUES (@p0, 'Публичное акционерное общество Банк', 'ПАО Банк', '7707083893', '044525225')", bankId)
         Dim ds As New DeptorAccountDS()
         For Each item In {New With {.Number = "40702810000000000001", .Type = 1L}, New With {.Number = "40702810000000000002", .Type = 3L}}
             Dim row = DeptorAccountBO.NewDeptorAccountRow(ds)
@@ -176,7 +152,7 @@ Public Class PartBTests
         Assert.Equal("40702810000000000001", accounts.Single(Function(a) a.object_type = DBCommon.AccountOwnerObjectType_Deptor AndAlso a.account_is_main AndAlso a.main_account).account)
         ' A statement can be booked only to an account whose kind has an accounting group in the procedure.
         Assert.Empty(DeptorAccountBO.GetNotClosedWithAppointByAccountGroupAndManprocId(_manProcId).DeptorAccount)
-        Execute(String.Format("INSERT INTO Account (account_id, manproc_id, account_group, account_name) VALUES ('{0}', '{1}', 1, 'Основной')", Guid.NewGuid(), _manProcId))
+        SchemaDatabase.Execute("INSERT INTO Account (account_id, manproc_id, account_group, account_name) VALUES (@p0, @p1, 1, 'Основной')", Guid.NewGuid(), _manProcId)
         Assert.Equal("40702810000000000001", DeptorAccountBO.GetNotClosedWithAppointByAccountGroupAndManprocId(_manProcId).DeptorAccount.Single().account)
 
         Dim info = DeptorAccountBO.GetDebtorAccountsInfo(_deptorId).Cast(Of GARTARO.Domain.Debtor.BankAccount.DebtorBankAccount)().First()
@@ -314,7 +290,8 @@ Public Class PartBTests
         Dim second = AddClaim("ООО Бета", 3, 1, 2000D, New Date(2024, 3, 1))
         For Each item In {New With {.Claim = first, .Inn = "7700000001"}, New With {.Claim = second, .Inn = "7700000002"}}
             Dim contactId = Guid.NewGuid()
-            Execute(String.Format("INSERT INTO Contact (contact_id, lastname, inn) VALUES ('{0}', 'Кредитор', '{1}'); UPDATE CreditorRegistry SET contact_id = '{0}' WHERE registry_id = '{2}'", contactId, item.Inn, item.Claim.registry_id))
+            SchemaDatabase.Execute("INSERT INTO Contact (contact_id, lastname, inn) VALUES (@p0, 'Кредитор', @p1)", contactId, item.Inn)
+            SchemaDatabase.Execute("UPDATE CreditorRegistry SET contact_id = @p0 WHERE registry_id = @p1", contactId, item.Claim.registry_id)
         Next
 
         Dim thirdFirst = FO.RegistryClaimFO.Instance.PredefinedFilters.Cast(Of GARTARO.Filters.Core.NamedCustomDBFilter)().Single(Function(f) f.Name = "Третья очередь (часть 1)")
@@ -330,12 +307,6 @@ Public Class PartBTests
         Assert.Equal(second.claim_id, ds.CreditorClaim.Single().claim_id)
     End Sub
     Public Sub Dispose() Implements IDisposable.Dispose
-        DB.CloseDatabaseConnection()
-        Using server As New NpgsqlConnection(ConnectionString("postgres"))
-            server.Open()
-            Using command As New NpgsqlCommand("DROP DATABASE IF EXISTS " & _database, server)
-                command.ExecuteNonQuery()
-            End Using
-        End Using
+        _database.Dispose()
     End Sub
 End Class

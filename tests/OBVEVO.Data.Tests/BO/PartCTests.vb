@@ -1,6 +1,5 @@
 Imports System.Data.SqlClient
 Imports System.IO
-Imports Npgsql
 Imports OBVEVO.Common.CS
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
@@ -14,45 +13,11 @@ Imports OBVEVO.Data.BO.Mail
 Public Class PartCTests
     Implements IDisposable
 
-    Private ReadOnly _database As String = "ama_test_" & Guid.NewGuid().ToString("N")
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _manProcId As Guid = Guid.NewGuid()
 
-    Private Shared Function Env(name As String, defaultValue As String) As String
-        Dim value = Environment.GetEnvironmentVariable(name)
-        Return If(String.IsNullOrEmpty(value), defaultValue, value)
-    End Function
-
-    Private Shared Function ConnectionString(database As String) As String
-        Return New NpgsqlConnectionStringBuilder() With {.Host = Env("AMA_TEST_PGHOST", "localhost"), .Port = Integer.Parse(Env("AMA_TEST_PGPORT", "5432")),
-            .Username = Env("AMA_TEST_PGUSER", "postgres"), .Password = Env("AMA_TEST_PGPASSWORD", "postgres"), .Database = database, .Pooling = False}.ToString()
-    End Function
-
-    Private Shared Sub OnServer(sql As String)
-        Using server As New NpgsqlConnection(ConnectionString("postgres"))
-            server.Open()
-            Using command As New NpgsqlCommand(sql, server)
-                command.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
-    Public Sub New()
-        OnServer("CREATE DATABASE " & _database)
-        DB.g_Connection = New NpgsqlConnection(ConnectionString(_database))
-        DB.g_Connection.Open()
-        Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")))
-    End Sub
-
-    Private Shared Sub Execute(sql As String)
-        Using command = DB.g_Connection.CreateCommand()
-            command.CommandText = sql
-            command.ExecuteNonQuery()
-        End Using
-    End Sub
-
     Public Sub Dispose() Implements IDisposable.Dispose
-        DB.CloseDatabaseConnection()
-        OnServer("DROP DATABASE IF EXISTS " & _database & " WITH (FORCE)")
+        _database.Dispose()
     End Sub
 
     Private Function NewMailOut(number As String, sent As Date, Optional isList As Boolean = False) As Guid
@@ -216,7 +181,7 @@ Public Class PartCTests
     <Fact>
     Public Sub AMeetingIsTheCurrentOfItsKindAndTheEarliestHeldCreditorsMeetingIsTheFirst()
         Dim managerId = Guid.NewGuid(), procedureId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), deptorId = Guid.NewGuid()
-        Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES ('{0}', '{1}', '{2}', '{3}')", _manProcId, managerId, procedureId, deptorId))
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES (@p0, @p1, @p2, @p3)", _manProcId, managerId, procedureId, deptorId)
         Dim failed = NewMeeting(AssemblyType.Creditors, New Date(2024, 1, 10), False)
         Dim held = NewMeeting(AssemblyType.Creditors, New Date(2024, 2, 10), True)
         Dim session = NewMeeting(AssemblyType.Committee, New Date(2024, 3, 1), True)
@@ -236,16 +201,16 @@ Public Class PartCTests
 
     Private Shared Sub AddClaim(manProcId As Guid, contactId As Guid, queue As Integer, sum As Decimal, Optional canVote As Boolean = True)
         Dim registryId = Guid.NewGuid()
-        Execute(String.Format("INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, queue, part) VALUES ('{0}', '{1}', '{2}', {3}, 1)", registryId, manProcId, contactId, queue))
-        Execute(String.Format(Globalization.CultureInfo.InvariantCulture, "INSERT INTO CreditorClaim (claim_id, registry_id, claim_sum, canvote) VALUES ('{0}', '{1}', {2}, {3})", Guid.NewGuid(), registryId, sum, canVote))
+        SchemaDatabase.Execute("INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, queue, part) VALUES (@p0, @p1, @p2, @p3, 1)", registryId, manProcId, contactId, queue)
+        SchemaDatabase.Execute("INSERT INTO CreditorClaim (claim_id, registry_id, claim_sum, canvote) VALUES (@p0, @p1, @p2, @p3)", Guid.NewGuid(), registryId, sum, canVote)
     End Sub
 
     <Fact>
     Public Sub ARegistryRowCarriesItsCreditorsInnAndAddress()
         Dim contactId = Guid.NewGuid()
-        Execute(String.Format("INSERT INTO Contact (contact_id, inn, post_index, region1, city, a_address) VALUES ('{0}', '7707083893', '117997', 'Москва', 'Москва', 'ул. Вавилова, 19')", contactId))
+        SchemaDatabase.Execute("INSERT INTO Contact (contact_id, inn, post_index, region1, city, a_address) VALUES (@p0, '7707083893', '117997', 'Москва', 'Москва', 'ул. Вавилова, 19')", contactId)
         Dim registryId = Guid.NewGuid()
-        Execute(String.Format("INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, queue, part) VALUES ('{0}', '{1}', '{2}', 3, 1)", registryId, _manProcId, contactId))
+        SchemaDatabase.Execute("INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, queue, part) VALUES (@p0, @p1, @p2, 3, 1)", registryId, _manProcId, contactId)
         Dim ds As New CreditorRegistryDS()
         CreditorRegistryBO.GetById(registryId, ds)
         Dim row = ds.CreditorRegistry.Single()
@@ -255,7 +220,7 @@ Public Class PartCTests
 
     <Fact>
     Public Sub ACreditorVotesWithItsShareOfTheRegistrysVotingClaims()
-        Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES ('{0}', '{1}', '{2}', '{3}')", _manProcId, Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid()))
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES (@p0, @p1, @p2, @p3)", _manProcId, Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid())
         Dim bank = Guid.NewGuid(), supplier = Guid.NewGuid(), assemblyId = Guid.NewGuid()
         AddClaim(_manProcId, bank, 3, 750D)
         AddClaim(_manProcId, supplier, 3, 200D)
@@ -379,8 +344,8 @@ Public Class PartCTests
     <Fact>
     Public Sub AnActionOfThePlanIsDatedByItsRuleAndItsTaskDoneMarksItDone()
         Dim procedureType = DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
-        Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start) VALUES ('{0}', '{1}', '{2}', '{3}', '2024-01-10')",
-                              _manProcId, Guid.NewGuid(), procedureType, Guid.NewGuid()))
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start) VALUES (@p0, @p1, @p2, @p3, '2024-01-10')",
+                               _manProcId, Guid.NewGuid(), procedureType, Guid.NewGuid())
         Dim actions As New ActionDS()
         Dim action = ActionBO.NewContactRow(actions)
         action.procedure_id = procedureType
@@ -436,8 +401,8 @@ Public Class PartCTests
 
     <Fact>
     Public Sub AComingMeetingGivesItsUserOneMessageWhichIsReadAndDeleted()
-        Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES ('{0}', '{1}', '{2}', '{3}')",
-                              _manProcId, Guid.NewGuid(), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), Guid.NewGuid()))
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES (@p0, @p1, @p2, @p3)",
+                               _manProcId, Guid.NewGuid(), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), Guid.NewGuid())
         Dim soon = NewMeeting(AssemblyType.Creditors, New Date(2024, 3, 5), False)
         NewMeeting(AssemblyType.Creditors, New Date(2024, 4, 30), False)
         Dim userId = Guid.NewGuid()
@@ -457,8 +422,8 @@ Public Class PartCTests
     <Fact>
     Public Sub AFailedTradeLoadedFromEfrsbGivesTheUserOneMessageAndOtherTradeResultsNone()
         Dim debtorId = Guid.NewGuid()
-        Execute(String.Format("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES ('{0}', '{1}', '{2}', '{3}')",
-                              _manProcId, Guid.NewGuid(), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), debtorId))
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES (@p0, @p1, @p2, @p3)",
+                               _manProcId, Guid.NewGuid(), DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), debtorId)
         Dim failed = Guid.NewGuid()
         For Each message In {(failed, "Торги признаны несостоявшимися"), (Guid.NewGuid(), "Победитель торгов определён")}
             ElrolorMessagesBO.AddMessage(debtorId, New OBVEVO.Domain.Efrsb.FedresursMessageRecord() With {

@@ -1,5 +1,3 @@
-Imports System.IO
-Imports Npgsql
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 
@@ -14,36 +12,7 @@ Imports OBVEVO.Data.BO
 Public Class BusinessObjectTests
     Implements IDisposable
 
-    Private Shared Function Env(name As String, defaultValue As String) As String
-        Dim value = Environment.GetEnvironmentVariable(name)
-        Return If(String.IsNullOrEmpty(value), defaultValue, value)
-    End Function
-
-    Private ReadOnly _database As String = "ama_test_" & Guid.NewGuid().ToString("N")
-
-    Private Function ConnectionString(database As String) As String
-        Return New NpgsqlConnectionStringBuilder() With {.Host = Env("AMA_TEST_PGHOST", "localhost"), .Port = Integer.Parse(Env("AMA_TEST_PGPORT", "5432")),
-            .Username = Env("AMA_TEST_PGUSER", "postgres"), .Password = Env("AMA_TEST_PGPASSWORD", "postgres"), .Database = database, .Pooling = False}.ToString()
-    End Function
-
-    Public Sub New()
-        Using server As New NpgsqlConnection(ConnectionString("postgres"))
-            server.Open()
-            Using command As New NpgsqlCommand("CREATE DATABASE " & _database, server)
-                command.ExecuteNonQuery()
-            End Using
-        End Using
-        DB.g_Connection = New NpgsqlConnection(ConnectionString(_database))
-        DB.g_Connection.Open()
-        Execute(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")))
-    End Sub
-
-    Private Sub Execute(sql As String)
-        Using command = DB.g_Connection.CreateCommand()
-            command.CommandText = sql
-            command.ExecuteNonQuery()
-        End Using
-    End Sub
+    Private ReadOnly _database As New SchemaDatabase()
 
     Private Shared Function NewDebtor(name As String, category As String) As Guid
         Dim ds As New DeptorDS()
@@ -58,7 +27,7 @@ Public Class BusinessObjectTests
     <Fact>
     Public Sub ProcedureIsCreatedReadWithItsNamesAndUpdated()
         Dim managerId = Guid.NewGuid()
-        Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES ('" & managerId.ToString() & "', 'Петров', 'Пётр', 'Петрович')")
+        SchemaDatabase.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Петров', 'Пётр', 'Петрович')", managerId)
         Dim deptorId = NewDebtor("ООО ""Ромашка""", "Юридическое лицо")
         Dim ds As New ManagerProcedureDS()
         Dim row = ManagerProcedureBO.NewManagerProcedureRow(ds)
@@ -157,12 +126,6 @@ Public Class BusinessObjectTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        DB.CloseDatabaseConnection()
-        Using server As New NpgsqlConnection(ConnectionString("postgres"))
-            server.Open()
-            Using command As New NpgsqlCommand("DROP DATABASE IF EXISTS " & _database, server)
-                command.ExecuteNonQuery()
-            End Using
-        End Using
+        _database.Dispose()
     End Sub
 End Class
