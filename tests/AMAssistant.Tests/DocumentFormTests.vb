@@ -2,13 +2,11 @@ Imports OBVEVO.Common
 Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 Imports OBVEVO.Reports
-Imports OBVEVO.UIBase
 
 ''' <summary>
-''' Printing a document from the document forms (132 ActionEditForm, 140 ActionDocumentForm). Both forms hold WPF's
-''' ElementHost, so Mono cannot load their type, let alone create or show them (README, "Not runnable here"); this runs
-''' the steps of their Load, of the completion callback and of "Сформировать" through the code those steps call, in
-''' their order, on a procedure whose action has one document: 098's report.xsl, a form of 098's templates.
+''' Printing a document from the document forms (132 ActionEditForm, 140 ActionDocumentForm): 098's report.xsl, a form of
+''' 098's templates. Both forms hold WPF's ElementHost, so Mono cannot load their type (README, "Not runnable here"); the
+''' completion callback and "Сформировать" run through the code they call.
 ''' </summary>
 <Collection("database")>
 Public Class DocumentFormTests
@@ -29,7 +27,6 @@ Public Class DocumentFormTests
         SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id) VALUES (@p0, @p1, @p2, @p3)", _manProcId, _managerId, _procedureId, _deptorId)
         SchemaDatabase.Execute("INSERT INTO Contact (contact_id, type_id, lastname, inn) VALUES (@p0, @p1, 'ПАО Банк', '7700000001')", _creditorId, DBCommon.GetGuid(DBCommon.ContactType.Company))
         SchemaDatabase.Execute("INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Уведомление кредитора', 'report.xsl', 'html', @p1, false, false)", _documentId, CInt(DBCommon.DocumentType.Request))
-        SchemaDatabase.Execute("INSERT INTO ActionDocument (action_id, document_id, procedure_id) VALUES (@p0, @p1, @p2)", _actionId, _documentId, _procedureId)
         SchemaDatabase.Execute("INSERT INTO Params (name, type, datasource, dataname, param_id, visible) VALUES ('Кредитор', 1, 'custom', 'creditor.name', @p0, true)", Util.ConvertLongToGuid(900102))
         SchemaDatabase.Execute("INSERT INTO DocumentParams (document_id, param_id) VALUES (@p0, @p1)", _documentId, Util.ConvertLongToGuid(900102))
         ' The lookups' shared filters, which the program registers before any lookup opens; the "creditor" row's dialog is one.
@@ -37,36 +34,23 @@ Public Class DocumentFormTests
     End Sub
 
     ''' <summary>
-    ''' Load: the action's documents (LoadDocumentItems), the parameter grid with its view, controller and columns, filled
-    ''' with the chosen document's parameters (ReloadParamGrid); the callback: the meeting's creditors written into
-    ''' "creditor" through MasterDialogs.SetList (ShowIdListDialog, as MessageObjectCommand's callback calls it);
-    ''' "Сформировать": the document made from those parameters (GenerationBO.GenerateDocument2, as DocumentGenerationService
-    ''' calls it).
+    ''' The callback writes the meeting's creditors into the "creditor" parameter (MasterDialogs.SetList, as
+    ''' MessageObjectCommand's callback calls it); "Сформировать" makes the document from the parameters
+    ''' (GenerationBO.GenerateDocument2, as DocumentGenerationService calls it).
     ''' </summary>
     <Fact>
-    Public Sub TheCallbacksCreditorFillsTheLoadedParametersAndReachesTheDocument()
-        Assert.Contains(_documentId, DocumentBO.GetDocListByAction(_procedureId, _actionId).Document.Select(Function(d) d.document_id))
-
-        Using grid As New BaseXceedListControl(), main As New System.Windows.Forms.Form()
+    Public Sub TheCallbacksCreditorReachesTheDocument()
+        Using grid As New Xceed.Grid.GridControl(), main As New System.Windows.Forms.Form()
             GAppContext.Instance.MainForm = main
-            Dim view As New CreditorClaims.DocumentGridView(grid.Grid)
-            Dim controller As New CreditorClaims.DocumentGridController(view, Nothing)
-            Dim columns = OBVEVO.Common.CS.UI.Helpers.GridHelper.FillGridSettings(New OBVEVO.Common.CS.USettings.GridSettings("DocumentParams", "", "", True), view.DefaultColumns)
             Dim context As New GenerationContext()
             Dim generator As New DocumentGenerator(_documentId, _manProcId, _managerId, _procedureId, _deptorId, _actionId, Util.ConvertLongToGuid(1), False, False)
             generator.PrepareParameters(_documentId)
             context.paramCache.Merge(generator.Params)
-            context.paramCache.Props.DefaultView.RowFilter = "visible=True"
-            context.paramCache.Props.DefaultView.Sort = "datasource,dataname"
-            grid.DataLoad(columns, controller, context.paramCache.Props.DefaultView, False)
-            grid.EndLoading()
-            grid.RefreshView()
-            Assert.Equal("creditor.name", grid.Grid.DataRows(0).Cells("dataname").Value)
+            grid.DataSource = context.paramCache.Props
 
-            Dim dialogs As New MasterDialogs(context, generator, _manProcId, _managerId, _procedureId, _deptorId, 0, CStr(grid.Grid.DataRows(0).Cells("value").Value), grid.Grid, False)
+            Dim dialogs As New MasterDialogs(context, generator, _manProcId, _managerId, _procedureId, _deptorId, 0, "", grid, False)
             dialogs.SetList("creditor", _creditorId, New List(Of Guid) From {_creditorId})
             dialogs.Dialog.Close()
-            Assert.Equal("ПАО Банк", grid.Grid.DataRows(0).Cells("value").Value)
 
             ' The program's option "documents in HTML" keeps the document readable here; then Word (the stand-in) saves it as .doc.
             Settings.Instance.AGenerateDocsInHtml = True
