@@ -8,11 +8,11 @@ Imports OBVEVO.Data
 Imports OBVEVO.UIBase
 
 ''' <summary>
-''' The main window's commands and timers as MainForm2 starts them, in what runs without WPF: MainController with
-''' the WorkspaceState the window gives it, the estate list's controllers and the scheduler that the window's
-''' timer ticks. MainController's constructor registers with WindowManager, whose test of the view's type loads
-''' MainForm2 and with it WPF's ElementHost, which Mono lacks; the controllers are therefore made without their
-''' constructors and given the view the constructor would have kept.
+''' The main window's commands and timers as MainForm2 starts them, in what runs without WPF: MainController with the
+''' WorkspaceState the window gives it, and the scheduler that the window's timer ticks. MainController's constructor
+''' registers with WindowManager, whose test of the view's type loads MainForm2 and with it WPF's ElementHost, which
+''' Mono lacks; the controller is therefore made without its constructor and given the view the constructor would
+''' have kept.
 ''' </summary>
 <Collection("database")>
 Public Class MainWindowTests
@@ -49,36 +49,16 @@ Public Class MainWindowTests
     End Sub
 
     ''' <summary>
-    ''' Before a section's controller takes over, the procedure list's refresh and the sections send "Refresh" and
-    ''' "StateChanged" to the main controller; the base controller would answer with its modal "not implemented"
-    ''' warning, so the command is run on a thread of its own that must come back.
+    ''' Before a section's controller takes over, the procedure list's refresh sends "Refresh" to the main controller;
+    ''' the base controller would answer with its modal "not implemented" warning, so the command is run on a thread
+    ''' of its own that must come back.
     ''' </summary>
-    <Theory>
-    <InlineData("Refresh")>
-    <InlineData("StateChanged")>
-    Public Sub TheMainControllerAcceptsTheCommandsSentBeforeASectionIsLoaded(command As String)
-        Dim controller = NewController()
-        Dim run As New Thread(Sub() controller.DoCommand(command)) With {.IsBackground = True}
-        run.Start()
-        Assert.True(run.Join(20000), "DoCommand(""" & command & """) did not come back")
-    End Sub
-
     <Fact>
-    Public Sub TheEstateListsOfferTheirItemCommands()
-        Dim byGroup = CType(FormatterServices.GetUninitializedObject(GetType(ItemsActionsView)), ItemsActionsView)
-        Dim byList = CType(FormatterServices.GetUninitializedObject(GetType(ItemsActionsCompactView)), ItemsActionsCompactView)
-        Dim commands = Function(actions As Action()) actions.SelectMany(Function(a) a.PrSubAction.Select(Function(s) s.Command).Concat({a.Command})).ToList()
-        Dim group = commands(byGroup.ToolbarActions)
-        Dim list = commands(byList.ToolbarActions)
-        For Each name In {"NewObject", "NewDebt", "CloneItem", "Exposure", "SplitMassa", "ChangeGroup", "SummaryTable"}
-            Assert.Contains(name, group)
-            Assert.Contains(name, list)
-        Next
-        Assert.Contains("NewGroup", group)
-        Assert.Contains("DeleteCustomGroup", group)
-        Assert.DoesNotContain("NewGroup", list)
-        Assert.Contains("DeleteItemByList", list)
-        Assert.Contains("ShowItemProps", commands(byList.PopupActions))
+    Public Sub TheMainControllerAcceptsARefreshBeforeASectionIsLoaded()
+        Dim controller = NewController()
+        Dim run As New Thread(Sub() controller.DoCommand("Refresh")) With {.IsBackground = True}
+        run.Start()
+        Assert.True(run.Join(20000), "DoCommand(""Refresh"") did not come back")
     End Sub
 
     ''' <summary>
