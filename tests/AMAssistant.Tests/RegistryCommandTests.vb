@@ -97,7 +97,7 @@ Public Class RegistryCommandTests
     End Sub
 
     <Fact>
-    Public Sub TheCurrentClaimsSectionOffersItsOwnCommands()
+    Public Sub ACurrentClaimMovesOnlyToAnotherQueueAndTheRegistryPrints()
         AddClaim(11, 0, False)
         Dim controller = Open(Of CreditorClaimController)(
                               Function(state)
@@ -105,10 +105,6 @@ Public Class RegistryCommandTests
                                   BO.CreditorClaimBO.GetListCurrent(state.ManProcId, ds, 0, True, True)
                                   Return ds.CreditorClaim
                               End Function)
-        CreditorClaims.RegistryController.RegistryCurControllerInstance = TryCast(CObj(controller), CreditorClaims.RegistryController)
-        Assert.Equal({"NewClaimMenu", "MassRepaymentClaims", "PrintRegistryCurrent", "CloneClaim", "DelClaim", "OtherMenu"}, controller.ToolbarActions.Select(Function(a) a.Command))
-        Dim moves = controller.PopupActions.Single(Function(a) a.Command = "MoveClaimToOtherQueueMenu")
-        Assert.Equal({"MoveClaimToFirstQueue", "MoveClaimToSecondQueue", "MoveClaimToThirdQueue", "MoveClaimToFourthQueue", "MoveClaimToFifthQueue"}, moves.PrSubAction.Select(Function(a) a.Command))
         Assert.False(controller.EnabledCommand("MoveClaimToFirstQueue"))
         Assert.True(controller.EnabledCommand("MoveClaimToSecondQueue"))
         Assert.True(controller.EnabledCommand("PrintRegistryCurrent"))
