@@ -1,5 +1,4 @@
 Imports System.Windows.Forms
-Imports Microsoft.Win32
 Imports OBVEVO.Data
 Imports OBVEVO.Interop
 
@@ -11,22 +10,17 @@ Imports OBVEVO.Interop
 Public Class AccountTransactionImporter1CTests
     Implements IDisposable
 
-    Private Const Titles As String = "Software\1C\1Cv7\7.7\Titles"
     Private ReadOnly _database As New SchemaDatabase()
-    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "ledger1c-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _infobase As Infobase1C
 
     Public Sub New()
-        Directory.CreateDirectory(_folder)
-        File.WriteAllText(Path.Combine(_folder, "1Cv7.xml"),
+        _infobase = New Infobase1C(
             "<infobase calculatedTo='2024-03-31'>" &
             "<entry date='2024-03-05' debit='51' credit='62' sum='1000' description='Оплата от покупателя'/>" &
             "<entry date='2024-03-10' debit='60' credit='51.1' sum='250.5' description='Оплата поставщику'/>" &
             "<entry date='2024-03-12' debit='510' credit='10' sum='50' description='Другой счет'/>" &
             "<entry date='2024-04-02' debit='51' credit='62' sum='70' description='После периода'/>" &
             "</infobase>")
-        Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(Titles)
-            key.SetValue(_folder, "Тестовая база")
-        End Using
     End Sub
 
     <Fact>
@@ -65,10 +59,7 @@ Public Class AccountTransactionImporter1CTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(Titles)
-            key.DeleteValue(_folder, False)
-        End Using
-        Directory.Delete(_folder, True)
+        _infobase.Dispose()
         _database.Dispose()
     End Sub
 End Class

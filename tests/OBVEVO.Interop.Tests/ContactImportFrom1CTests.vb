@@ -1,5 +1,4 @@
 Imports System.Windows.Forms
-Imports Microsoft.Win32
 Imports OBVEVO.Data
 Imports OBVEVO.Interop
 
@@ -11,13 +10,11 @@ Imports OBVEVO.Interop
 Public Class ContactImportFrom1CTests
     Implements IDisposable
 
-    Private Const Titles As String = "Software\1C\1Cv7\7.7\Titles"
     Private ReadOnly _database As New SchemaDatabase()
-    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "contacts1c-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _infobase As Infobase1C
 
     Public Sub New()
-        Directory.CreateDirectory(_folder)
-        File.WriteAllText(Path.Combine(_folder, "1Cv7.xml"),
+        _infobase = New Infobase1C(
             "<infobase calculatedTo='2024-03-31'>" &
             "<enum name='ВидыКонтрагентов'><value id='Физ' present='Физическое лицо'/><value id='Юр' present='Юридическое лицо'/></enum>" &
             "<catalog name='Банки'><attr name='Адрес'/><attr name='Телефоны'/><attr name='КоррСчет'/>" &
@@ -34,9 +31,6 @@ Public Class ContactImportFrom1CTests
             "<item code='006' description='Иванов'><v name='ПолнНаименование'>ИП Иванов  Иван Иванович</v>" &
             "<v name='ПочтовыйАдрес'>170001, г. Тверь, ул. Ленина, 1</v><v name='ИНН'>690200112202</v><v name='ВидКонтрагента'>Юр</v></item>" &
             "</catalog></infobase>")
-        Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(Titles)
-            key.SetValue(_folder, "Тестовая база")
-        End Using
     End Sub
 
     <Fact>
@@ -61,10 +55,7 @@ Public Class ContactImportFrom1CTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(Titles)
-            key.DeleteValue(_folder, False)
-        End Using
-        Directory.Delete(_folder, True)
+        _infobase.Dispose()
         _database.Dispose()
     End Sub
 End Class

@@ -1,5 +1,4 @@
 Imports System.Windows.Forms
-Imports Microsoft.Win32
 Imports Npgsql
 Imports OBVEVO.Data
 Imports OBVEVO.Interop
@@ -12,13 +11,11 @@ Imports OBVEVO.Interop
 Public Class EstateImport1CTests
     Implements IDisposable
 
-    Private Const Titles As String = "Software\1C\1Cv7\7.7\Titles"
     Private ReadOnly _database As New SchemaDatabase()
-    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "estate1c-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _infobase As Infobase1C
 
     Public Sub New()
-        Directory.CreateDirectory(_folder)
-        File.WriteAllText(Path.Combine(_folder, "1Cv7.xml"),
+        _infobase = New Infobase1C(
             "<infobase calculatedTo='2024-03-31'><enum name='ГруппыОС'><value id='Здания' present='Здания'/></enum><enum name='ВидыСчетов'><value id='Расчетный' present='Расчетный'/></enum>" &
             "<catalog name='Банки'><attr name='Адрес' type='s'/><attr name='Телефоны' type='s'/><attr name='КоррСчет' type='s'/>" &
             "<item code='044525225' description='ПАО Банк'><v name='КоррСчет'>30101810400000000225</v></item></catalog>" &
@@ -27,9 +24,6 @@ Public Class EstateImport1CTests
             "<entry date='2024-03-05' debit='51' debitSubconto='БанковскиеСчета:001' credit='62' sum='1000'/>" &
             "<entry date='2024-03-06' debit='50' credit='62' sum='300'/>" &
             "</infobase>")
-        Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(Titles)
-            key.SetValue(_folder, "Тестовая база")
-        End Using
     End Sub
 
     ''' <summary>A debtor's procedure, the debtor's bank (BIK and correspondent account as the import matches them) and its account there.</summary>
@@ -89,10 +83,7 @@ Public Class EstateImport1CTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(Titles)
-            key.DeleteValue(_folder, False)
-        End Using
-        Directory.Delete(_folder, True)
+        _infobase.Dispose()
         _database.Dispose()
     End Sub
 End Class
