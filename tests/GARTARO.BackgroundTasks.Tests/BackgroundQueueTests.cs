@@ -13,13 +13,14 @@ using Xunit;
 /// The background-tasks queue: report generations enqueued as the mass-report form does, and
 /// picked by the console's runner, over a database made from the schema.
 /// </summary>
-public class BackgroundQueueTests : IClassFixture<GartaroDatabase>
+public class BackgroundQueueTests : IClassFixture<SchemaDatabase>
 {
-    readonly GartaroDatabase _db;
+    readonly SchemaDatabase _db;
 
-    public BackgroundQueueTests(GartaroDatabase db)
+    public BackgroundQueueTests(SchemaDatabase db)
     {
         _db = db;
+        _db.WriteSettings();
     }
 
     static BackgroundTasksInfo Enqueue(Guid author, int procedures, DateTime start)

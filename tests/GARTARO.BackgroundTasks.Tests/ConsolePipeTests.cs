@@ -19,13 +19,14 @@ using Xunit;
 /// The background-tasks console started as its own process and driven over its named pipe the way
 /// the program's client does: one JSON line per message.
 /// </summary>
-public class ConsolePipeTests : IClassFixture<GartaroDatabase>
+public class ConsolePipeTests : IClassFixture<SchemaDatabase>
 {
-    readonly GartaroDatabase _db;
+    readonly SchemaDatabase _db;
 
-    public ConsolePipeTests(GartaroDatabase db)
+    public ConsolePipeTests(SchemaDatabase db)
     {
         _db = db;
+        _db.WriteSettings();
     }
 
     static void Send(StreamWriter writer, BackgroundTasksPipeEventType eventType, object payload) =>
@@ -120,8 +121,9 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
     {
         var store = Path.Combine(Path.GetTempPath(), _db.Name + "_fm");
         var settings = Path.Combine(Environment.GetEnvironmentVariable("APPDATA"), "EvvoTo", "AMA", "settings.config");
-        if (!Directory.Exists(store))
-            File.WriteAllText(settings, File.ReadAllText(settings).Replace("</Settings>", "<FMPATH>" + store + "</FMPATH></Settings>"));
+        var text = File.ReadAllText(settings);
+        if (!text.Contains("<FMPATH>"))
+            File.WriteAllText(settings, text.Replace("</Settings>", "<FMPATH>" + store + "</FMPATH></Settings>"));
         return Directory.CreateDirectory(store).FullName;
     }
 
@@ -149,8 +151,8 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
         var task = Queue(author, TaskOperationType.GenerationReportAU, manproc);
 
         Assert.Equal(new[] { TaskCurrentStatusType.Executing, TaskCurrentStatusType.Completed }, await RunConsole(author, task.Id));
-        Assert.Equal(1L, _db.Scalar("SELECT count(*) FROM Report WHERE manproc_id = @p", ("p", manproc)));
-        var fileName = (string)_db.Scalar("SELECT file_name FROM Report WHERE manproc_id = @p AND status = '1'", ("p", manproc));
+        Assert.Equal(1L, _db.Scalar("SELECT count(*) FROM Report WHERE manproc_id = @p0", manproc));
+        var fileName = (string)_db.Scalar("SELECT file_name FROM Report WHERE manproc_id = @p0 AND status = '1'", manproc);
         Assert.EndsWith("кв_Иванов_ИИ_РИ", fileName);
         // Word (the stand-in) saves the rendered page as a Word document.
         using (var report = new System.IO.Compression.ZipArchive(File.OpenRead(Assert.Single(Directory.GetFiles(store, fileName + ".doc", SearchOption.AllDirectories)))))
@@ -170,8 +172,8 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
 
         Assert.Equal(new[] { TaskCurrentStatusType.Executing, TaskCurrentStatusType.Completed }, await RunConsole(author, task.Id));
         // Ready, Approved and Sent each leave their date on the way.
-        Assert.Equal(1L, _db.Scalar("SELECT count(*) FROM Report WHERE manproc_id = @p AND status = '4' AND ready_date IS NOT NULL" +
-            " AND approve_date IS NOT NULL AND sent_date IS NOT NULL AND creditor_sent_date IS NULL", ("p", manproc)));
+        Assert.Equal(1L, _db.Scalar("SELECT count(*) FROM Report WHERE manproc_id = @p0 AND status = '4' AND ready_date IS NOT NULL" +
+            " AND approve_date IS NOT NULL AND sent_date IS NOT NULL AND creditor_sent_date IS NULL", manproc));
     }
 
     [Fact]
@@ -196,7 +198,7 @@ public class ConsolePipeTests : IClassFixture<GartaroDatabase>
         // sending service) is not here, so the send fails and the temporary copy is removed.
         var details = BackgroundTasksDAO.GetById(task.Id).TaskDetailsLogJson;
         Assert.Contains("\"Отправка отчёта кредиторам\"", details);
-        Assert.Equal("4", _db.Scalar("SELECT status FROM Report WHERE manproc_id = @p", ("p", manproc)));
+        Assert.Equal("4", _db.Scalar("SELECT status FROM Report WHERE manproc_id = @p0", manproc));
         Assert.False(File.Exists(Path.Combine(Path.GetDirectoryName(reports), "_temp.doc")));
     }
 }

@@ -8,18 +8,20 @@ using GARTARO.NameDeclension.Data;
 using OBVEVO.Domain.Declension;
 using Xunit;
 
-public class DatabaseJobTests : IClassFixture<TestDatabase>
+public class DatabaseJobTests : IDisposable
 {
-    readonly TestDatabase _db;
+    // The tables these jobs write, as their SQL names them.
+    readonly SchemaDatabase _db = new SchemaDatabase(
+        "CREATE TABLE Logs (logs_id uuid PRIMARY KEY, date_change timestamp, act_event text, author uuid, manproc_id uuid, " +
+        "description text, name_section text, id_record uuid, name_table text, file_path text); " +
+        "CREATE TABLE NameDeclension (declension_id uuid PRIMARY KEY, json text)");
 
-    public DatabaseJobTests(TestDatabase db)
+    public DatabaseJobTests()
     {
-        _db = db;
-        // The tables these jobs write, as their SQL names them.
-        _db.Exec("CREATE TABLE IF NOT EXISTS Logs (logs_id uuid PRIMARY KEY, date_change timestamp, act_event text, author uuid, manproc_id uuid, " +
-                 "description text, name_section text, id_record uuid, name_table text, file_path text)");
-        _db.Exec("CREATE TABLE IF NOT EXISTS NameDeclension (declension_id uuid PRIMARY KEY, json text)");
+        _db.WriteSettings();
     }
+
+    public void Dispose() => _db.Dispose();
 
     [Fact]
     public void Connection_by_settings_file_opens_the_PostgreSQL_database_it_names()

@@ -1,5 +1,4 @@
 using System;
-using System.IO;
 using GARTARO.Data.CS.EFRSB;
 using OBVEVO.Data;
 using Xunit;
@@ -30,21 +29,7 @@ public class EfrsbFinalReportTests : IClassFixture<SchemaDatabase>
         _db.Insert("ItemList", ("item_id", Guid.NewGuid()), ("manproc_id", _manproc),
             ("group_id", DBCommon.GetGuid(DBCommon.SystemItemGroups.Земельный_участок)), ("name", "Участок"),
             ("price_permanent", 1000.0), ("price_estimation", 1500.0), ("json", "{\"KadastrNumber\":\"77:01:0001\"}"));
-        SettingsFor(db);
-    }
-
-    /// <summary>The user's settings.config (under a temporary APPDATA) naming the test database, which the finish status's DAO opens itself.</summary>
-    static void SettingsFor(SchemaDatabase db)
-    {
-        string name;
-        using (var conn = db.Open()) name = conn.Database;
-        string Env(string key, string fallback) => Environment.GetEnvironmentVariable(key) ?? fallback;
-        var folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), name, "EvvoTo", "AMA"));
-        Environment.SetEnvironmentVariable("APPDATA", folder.Parent.Parent.FullName);
-        File.WriteAllText(Path.Combine(folder.FullName, "settings.config"),
-            $"<?xml version=\"1.0\" encoding=\"utf-8\"?><Settings><DBTYPE>PG</DBTYPE><DBSERVER>{Env("AMA_TEST_PGHOST", "localhost")}</DBSERVER>" +
-            $"<DBPORT>{Env("AMA_TEST_PGPORT", "5432")}</DBPORT><DBNAME>{name}</DBNAME><DBUSER>{Env("AMA_TEST_PGUSER", "postgres")}</DBUSER>" +
-            $"<DBPASSWORD>{Env("AMA_TEST_PGPASSWORD", "postgres")}</DBPASSWORD><SSL>False</SSL></Settings>");
+        _db.WriteSettings();
     }
 
     [Fact]

@@ -9,13 +9,14 @@ using Xunit;
 /// The EFRSB publications a procedure needs (EfrsbDemand), written and read through the DAO the
 /// program's forms use, over a database made from the schema.
 /// </summary>
-public class EfrsbDemandTests : IClassFixture<GartaroDatabase>
+public class EfrsbDemandTests : IClassFixture<SchemaDatabase>
 {
-    readonly GartaroDatabase _db;
+    readonly SchemaDatabase _db;
 
-    public EfrsbDemandTests(GartaroDatabase db)
+    public EfrsbDemandTests(SchemaDatabase db)
     {
         _db = db;
+        _db.WriteSettings();
     }
 
     static EfrsbDemandDS.EfrsbDemandRow Add(EfrsbDemandDS ds, Guid manProcId, Guid itemId, ItemType itemType, short messageType, short decree)

@@ -11,16 +11,17 @@ using Xunit;
 /// Marks of incoming mail as the marks page edits them (MailMarkExternal.Save) and as the mail
 /// list sets them, over a database made from the schema.
 /// </summary>
-public class MailMarkTests : IClassFixture<GartaroDatabase>
+public class MailMarkTests : IClassFixture<SchemaDatabase>
 {
-    readonly GartaroDatabase _db;
+    readonly SchemaDatabase _db;
 
-    public MailMarkTests(GartaroDatabase db)
+    public MailMarkTests(SchemaDatabase db)
     {
         _db = db;
+        _db.WriteSettings();
     }
 
-    object MarkOf(Guid mailId) => _db.Scalar("SELECT code_mark FROM MailIn WHERE mail_id = @id", ("id", mailId));
+    object MarkOf(Guid mailId) => _db.Scalar("SELECT code_mark FROM MailIn WHERE mail_id = @p0", mailId);
 
     [Fact]
     public void A_named_mark_is_set_on_mails_and_taken_off_them_when_its_name_is_cleared()
@@ -45,11 +46,11 @@ public class MailMarkTests : IClassFixture<GartaroDatabase>
             controller.AddMarkToMails(new[] { first, second }, mark.CodeNumber);
             Assert.Equal((short)1, MarkOf(first));
             controller.ClearMarks(new[] { second });
-            Assert.Equal(DBNull.Value, MarkOf(second));
+            Assert.Null(MarkOf(second));
 
             page.Save("[{\"codeNumber\":1,\"name\":\"\",\"colorCode\":\"#ff0000\"}]");
             Assert.Empty(controller.GetMarks());
-            Assert.Equal(DBNull.Value, MarkOf(first));
+            Assert.Null(MarkOf(first));
         }
     }
 }

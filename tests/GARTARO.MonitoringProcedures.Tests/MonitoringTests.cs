@@ -29,15 +29,16 @@ using Xunit;
 /// The monitoring window's settings and its tabs' lists, as the page asks for them through each
 /// tab's host object, over a database made from the schema.
 /// </summary>
-public class MonitoringTests : IClassFixture<GartaroDatabase>
+public class MonitoringTests : IClassFixture<SchemaDatabase>
 {
-    readonly GartaroDatabase _db;
+    readonly SchemaDatabase _db;
     static readonly Guid Manager = Guid.NewGuid(), OtherManager = Guid.NewGuid();
     const int Observation = 5, Competitive = 6, OldObservation = 1;
 
-    public MonitoringTests(GartaroDatabase db)
+    public MonitoringTests(SchemaDatabase db)
     {
         _db = db;
+        _db.WriteSettings();
     }
 
     /// <summary>The page's side: every script a tab runs, to read its answers.</summary>
@@ -220,7 +221,7 @@ public class MonitoringTests : IClassFixture<GartaroDatabase>
             var submitted = tab.GetContent("{\"limit\":10,\"offset\":0,\"showSubmitted\":true}");
             Assert.Contains("Омега", submitted);
             Assert.DoesNotContain("Омикрон", submitted);
-            Assert.Contains("А40-1234/2024", (string)_db.Scalar("SELECT submit_message FROM ManagerProcedure WHERE manproc_id = @id", ("id", sent)));
+            Assert.Contains("А40-1234/2024", (string)_db.Scalar("SELECT submit_message FROM ManagerProcedure WHERE manproc_id = @p0", sent));
         }
     }
 

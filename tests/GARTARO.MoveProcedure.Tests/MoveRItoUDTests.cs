@@ -10,14 +10,15 @@ using Xunit;
 /// procedure form starts it (132 ManagerProcedureForm.4 → MoveRItoUD on the program's connection),
 /// over a database made from the schema and a file storage in a temporary folder.
 /// </summary>
-public class MoveRItoUDTests : IClassFixture<GartaroDatabase>
+public class MoveRItoUDTests : IClassFixture<SchemaDatabase>
 {
-    readonly GartaroDatabase _db;
+    readonly SchemaDatabase _db;
     static readonly Guid RI = new Guid("0000000A-0000-0000-0000-000000000000"), UD = new Guid("0000000B-0000-0000-0000-000000000000");
 
-    public MoveRItoUDTests(GartaroDatabase db)
+    public MoveRItoUDTests(SchemaDatabase db)
     {
         _db = db;
+        _db.WriteSettings();
         var settings = Path.Combine(Environment.GetEnvironmentVariable("APPDATA"), "EvvoTo", "AMA", "settings.config");
         var storage = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), _db.Name, "fm")).FullName;
         File.WriteAllText(settings, File.ReadAllText(settings).Replace("</Settings>", $"<FMPATH>{storage}</FMPATH></Settings>"));
@@ -49,9 +50,9 @@ public class MoveRItoUDTests : IClassFixture<GartaroDatabase>
         using (var conn = _db.Open())
             new MoveRItoUD(conn).MoveProcedure(ri, new ManagerProcedureRow { ManagerId = manager, DeptorId = debtor, ProcedureId = UD }, false, user);
 
-        var ud = (Guid)_db.Scalar("SELECT manproc_id FROM ManagerProcedure WHERE procedure_id = @ud AND deptor_id = @debtor", ("ud", UD), ("debtor", debtor));
-        Assert.True((bool)_db.Scalar("SELECT closed FROM ManagerProcedure WHERE manproc_id = @ri", ("ri", ri)));
-        object Copied(string sql) => _db.Scalar(sql + " AND manproc_id = @ud", ("ud", ud));
+        var ud = (Guid)_db.Scalar("SELECT manproc_id FROM ManagerProcedure WHERE procedure_id = @p0 AND deptor_id = @p1", UD, debtor);
+        Assert.True((bool)_db.Scalar("SELECT closed FROM ManagerProcedure WHERE manproc_id = @p0", ri));
+        object Copied(string sql) => _db.Scalar(sql + " AND manproc_id = @p0", ud);
         Assert.Equal("80080012345678", Copied("SELECT post_track_number FROM MailRegistry WHERE registry_name = 'Реестр 1'"));
         Assert.Equal(new DateTime(2024, 3, 15), Copied("SELECT remember_date FROM MailOut WHERE contact_data = 'ИФНС № 1' AND mail_registry_id IS NOT NULL"));
         Assert.Equal(new DateTime(2024, 3, 21), Copied("SELECT receive_date FROM MailIn WHERE document_info = 'Ответ'"));

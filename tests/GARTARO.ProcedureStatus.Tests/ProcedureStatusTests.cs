@@ -11,13 +11,14 @@ using Xunit;
 /// The completion result of a procedure saved and read back through the procedure status
 /// controller and its DAO, over a database made from the schema.
 /// </summary>
-public class ProcedureStatusTests : IClassFixture<GartaroDatabase>
+public class ProcedureStatusTests : IClassFixture<SchemaDatabase>
 {
-    readonly GartaroDatabase _db;
+    readonly SchemaDatabase _db;
 
-    public ProcedureStatusTests(GartaroDatabase db)
+    public ProcedureStatusTests(SchemaDatabase db)
     {
         _db = db;
+        _db.WriteSettings();
     }
 
     /// <summary>The host program's side: the EFRSB text and the linked EFRSB demand.</summary>
@@ -32,7 +33,7 @@ public class ProcedureStatusTests : IClassFixture<GartaroDatabase>
     }
 
     short StoredStatus(Guid manProcId) =>
-        (short)_db.Scalar("SELECT procedure_status FROM ManagerProcedure WHERE manproc_id = @id", ("id", manProcId));
+        (short)_db.Scalar("SELECT procedure_status FROM ManagerProcedure WHERE manproc_id = @p0", manProcId);
 
     [Fact]
     public void Completion_is_saved_with_the_procedure_status_changed_and_withdrawn_when_none_is_chosen()
@@ -77,11 +78,11 @@ public class ProcedureStatusTests : IClassFixture<GartaroDatabase>
         var finished = controller.GetProcedureFinishInfo(manProcId, false);
         Assert.Equal(Definition.NoFunds, finished.Definition);
         Assert.StartsWith("требований кредиторов, предусмотренных", finished.ReleaseText);
-        Assert.Null(_db.Scalar("SELECT release_text FROM ManagerProcedureFinish WHERE manproc_id = @id", ("id", manProcId)) as string);
+        Assert.Null(_db.Scalar("SELECT release_text FROM ManagerProcedureFinish WHERE manproc_id = @p0", manProcId) as string);
 
         controller.SaveProcedureFinishData(new ManagerProcedureFinishModel { ManProcId = manProcId, ProcedureFinishStatus = ProcedureFinishStatus.Active }, false);
         Assert.Equal(0, StoredStatus(manProcId));
-        Assert.Equal(0L, _db.Scalar("SELECT COUNT(*) FROM ManagerProcedureFinish WHERE manproc_id = @id", ("id", manProcId)));
+        Assert.Equal(0L, _db.Scalar("SELECT COUNT(*) FROM ManagerProcedureFinish WHERE manproc_id = @p0", manProcId));
         Assert.Equal(new[] { "demand Completed", "demand ProductionFinished", "delete demand" }, bridge.Calls);
     }
 }

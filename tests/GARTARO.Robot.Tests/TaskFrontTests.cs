@@ -10,13 +10,14 @@ using Xunit;
 /// The manager's task front as the task panel builds it: the case repository over the database,
 /// the task builder and the planner, at a fixed date.
 /// </summary>
-public class TaskFrontTests : IClassFixture<GartaroDatabase>
+public class TaskFrontTests : IClassFixture<SchemaDatabase>
 {
-    readonly GartaroDatabase _db;
+    readonly SchemaDatabase _db;
 
-    public TaskFrontTests(GartaroDatabase db)
+    public TaskFrontTests(SchemaDatabase db)
     {
         _db = db;
+        _db.WriteSettings();
     }
 
     class Today : ITimeProvider
@@ -82,7 +83,7 @@ public class TaskFrontTests : IClassFixture<GartaroDatabase>
             cases.Зарегистрировать_решение(task, "2");
 
             Assert.Equal(time.Now.Date, cases.Задача_решена(task).ДатаРешения);
-            Assert.Equal(user, _db.Scalar("SELECT assignee_id FROM Appointments WHERE manproc_id = @id", ("id", observation)));
+            Assert.Equal(user, _db.Scalar("SELECT assignee_id FROM Appointments WHERE manproc_id = @p0", observation));
             Assert.DoesNotContain(scheduler.Запланировать_фронт_задач(new List<IЗадача>(), procedures), t => t.Формулировка == task.Формулировка);
         }
     }

@@ -11,7 +11,7 @@ public class JsonStepTests
     [Fact]
     public void SpouseAddressTextBecomesAnAddressObjectWithAnId()
     {
-        using (var db = new TestDatabase("CREATE TABLE Deptor (deptor_id uuid PRIMARY KEY, category text, json text)"))
+        using (var db = new SchemaDatabase("CREATE TABLE Deptor (deptor_id uuid PRIMARY KEY, category text, json text)"))
         {
             Guid person = Guid.NewGuid(), company = Guid.NewGuid();
             string spouses = "{\"spouses\":[{\"lastName\":\"Иванова\",\"address\":\"г. Тула, ул. Ленина, 1\"}],\"dependents\":[]}";
@@ -35,7 +35,7 @@ public class JsonStepTests
     [Fact]
     public void ReceivableSaleFlagBecomesItsStatus()
     {
-        using (var db = new TestDatabase("CREATE TABLE PersonalItem (item_id uuid PRIMARY KEY, json text)"))
+        using (var db = new SchemaDatabase("CREATE TABLE PersonalItem (item_id uuid PRIMARY KEY, json text)"))
         {
             Guid item = Guid.NewGuid();
             db.Execute("INSERT INTO PersonalItem VALUES (@p0, @p1)", item,
@@ -55,7 +55,7 @@ public class JsonStepTests
     [Fact]
     public void FirstMortgageeOfTheListBecomesTheItemsMortgagee()
     {
-        using (var db = new TestDatabase("CREATE TABLE ItemList (item_id uuid PRIMARY KEY, is_personal boolean, json text)"))
+        using (var db = new SchemaDatabase("CREATE TABLE ItemList (item_id uuid PRIMARY KEY, is_personal boolean, json text)"))
         {
             Guid item = Guid.NewGuid();
             db.Execute("INSERT INTO ItemList VALUES (@p0, TRUE, @p1)", item,

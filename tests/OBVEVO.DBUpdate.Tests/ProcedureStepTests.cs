@@ -15,7 +15,7 @@ public class ProcedureStepTests
         "CREATE TABLE ManagerProcedure (manproc_id uuid PRIMARY KEY, manager_id uuid, deptor_id uuid, procedure_id uuid, " +
         "procedure_start timestamp, verdict_id text, closed boolean);";
 
-    static (Guid procedure, Guid deptor) AddProcedure(TestDatabase db, Guid type)
+    static (Guid procedure, Guid deptor) AddProcedure(SchemaDatabase db, Guid type)
     {
         Guid deptor = Guid.NewGuid(), procedure = Guid.NewGuid();
         db.Execute("INSERT INTO Deptor VALUES (@p0, 'ООО Ромашка')", deptor);
@@ -26,7 +26,7 @@ public class ProcedureStepTests
     [Fact]
     public void ActionsPlannedByHandBecomeTasksOnce()
     {
-        using (var db = new TestDatabase(Procedures +
+        using (var db = new SchemaDatabase(Procedures +
             "CREATE TABLE ActionList (action_id uuid PRIMARY KEY, procedure_id uuid, manproc_id uuid, name text, description text, recommendations text, " +
             "priority int, deadline int, from_date text);" +
             "CREATE TABLE ActionStatus (action_id uuid, manproc_id uuid, planned_date timestamp, done_action boolean);" +
@@ -57,7 +57,7 @@ public class ProcedureStepTests
     [Fact]
     public void AccountNamedMainBecomesTheMainAccountOfItsProcedure()
     {
-        using (var db = new TestDatabase("CREATE TABLE Account (account_id uuid PRIMARY KEY, manproc_id uuid, account_name text, is_main boolean)"))
+        using (var db = new SchemaDatabase("CREATE TABLE Account (account_id uuid PRIMARY KEY, manproc_id uuid, account_name text, is_main boolean)"))
         {
             Guid procedure = Guid.NewGuid(), main = Guid.NewGuid(), single = Guid.NewGuid();
             db.Execute("INSERT INTO Account VALUES (gen_random_uuid(), @p0, 'Касса', FALSE), (@p1, @p0, 'Основной счёт', FALSE), (@p2, gen_random_uuid(), 'Расчётный', FALSE)",
@@ -82,7 +82,7 @@ public class ProcedureStepTests
     public void RoleMissingRightsOnATableGetsAllFour()
     {
         string role = "ama_user_" + Guid.NewGuid().ToString("N").Substring(0, 8);
-        using (var db = new TestDatabase("CREATE TABLE Contact (contact_id uuid); CREATE TABLE Deptor (deptor_id uuid)"))
+        using (var db = new SchemaDatabase("CREATE TABLE Contact (contact_id uuid); CREATE TABLE Deptor (deptor_id uuid)"))
         {
             db.Execute("CREATE ROLE " + role);
             try

@@ -1,5 +1,4 @@
 using System;
-using System.IO;
 using System.Linq;
 using OBVEVO.DBUpdate.AppointmentUpdate;
 using OBVEVO.DBUpdate.ContactUpdate;
@@ -20,7 +19,7 @@ public class RowStepTests
         "CREATE TABLE ProcedureList (procedure_id uuid PRIMARY KEY, shortname text);" +
         "CREATE TABLE ManagerProcedure (manproc_id uuid PRIMARY KEY, deptor_id uuid, procedure_id uuid, assigned_manager_date timestamp, open_proc_court_doc_id uuid);";
 
-    static Guid AddProcedure(TestDatabase db, string debtor, int? regionId, string region)
+    static Guid AddProcedure(SchemaDatabase db, string debtor, int? regionId, string region)
     {
         Guid deptor = Guid.NewGuid(), procedure = Guid.NewGuid();
         db.Execute("INSERT INTO Deptor VALUES (@p0, @p1, @p2, @p3)", deptor, debtor, regionId, region);
@@ -31,7 +30,7 @@ public class RowStepTests
     [Fact]
     public void ItemsWithoutLocationTakeTheDebtorsRegionAndTheDebtorIsNamed()
     {
-        using (var db = new TestDatabase(Procedures + "CREATE TABLE ItemList (item_id uuid PRIMARY KEY, manproc_id uuid, region_code smallint)"))
+        using (var db = new SchemaDatabase(Procedures + "CREATE TABLE ItemList (item_id uuid PRIMARY KEY, manproc_id uuid, region_code smallint)"))
         {
             Guid coded = AddProcedure(db, "ООО Ромашка", 66, null), named = AddProcedure(db, "ООО Лютик", null, "Московская обл."),
                 unknown = AddProcedure(db, "ООО Василёк", null, "Нигде");
@@ -51,7 +50,7 @@ public class RowStepTests
     [Fact]
     public void ReceivablesWithoutRegionTakeTheDebtorsRegion()
     {
-        using (var db = new TestDatabase(Procedures + "CREATE TABLE DeptorsDebt (ID uuid PRIMARY KEY, manproc_id uuid, region_code smallint)"))
+        using (var db = new SchemaDatabase(Procedures + "CREATE TABLE DeptorsDebt (ID uuid PRIMARY KEY, manproc_id uuid, region_code smallint)"))
         {
             Guid procedure = AddProcedure(db, "ИП Петров", null, "Республика Татарстан");
             db.Execute("INSERT INTO DeptorsDebt VALUES (gen_random_uuid(), @p0, NULL)", procedure);
@@ -65,7 +64,7 @@ public class RowStepTests
     [Fact]
     public void ContactRegionCodesComeFromTheirRegionNames()
     {
-        using (var db = new TestDatabase("CREATE TABLE Contact (contact_id uuid PRIMARY KEY, region1 text, region2 text, id_region int, id_region_postal int)"))
+        using (var db = new SchemaDatabase("CREATE TABLE Contact (contact_id uuid PRIMARY KEY, region1 text, region2 text, id_region int, id_region_postal int)"))
         {
             Guid moscow = Guid.NewGuid(), kept = Guid.NewGuid();
             db.Execute("INSERT INTO Contact VALUES (@p0, 'г. Москва', 'Ханты-Мансийский автономный округ - Югра', NULL, NULL), (@p1, 'Тверская область', 'Марс', 5, NULL)", moscow, kept);
@@ -82,7 +81,7 @@ public class RowStepTests
     [Fact]
     public void ExactSumMovesToTheRecoveredSumAndConflictingSumsNameTheirProcedure()
     {
-        using (var db = new TestDatabase(Procedures +
+        using (var db = new SchemaDatabase(Procedures +
             "CREATE TABLE DeptorsDebt (ID uuid PRIMARY KEY, manproc_id uuid, ExactSumm numeric, sum_exacted numeric)"))
         {
             db.Execute("INSERT INTO ProcedureList VALUES ('00000002-0000-0000-0000-000000000000', 'КП')");
@@ -100,7 +99,7 @@ public class RowStepTests
     [Fact]
     public void ProcedureGetsTheCourtActOfTheManagersAssignmentDay()
     {
-        using (var db = new TestDatabase(Procedures +
+        using (var db = new SchemaDatabase(Procedures +
             "CREATE TABLE CourtDocuments (id uuid PRIMARY KEY, manproc_id uuid, publish_date timestamp, file_path text, in_file_storage boolean)"))
         {
             Guid procedure = AddProcedure(db, "ООО Ромашка", null, null), other = AddProcedure(db, "ООО Лютик", null, null);
@@ -122,7 +121,7 @@ public class RowStepTests
     [Fact]
     public void NewFlagsAreSetForRowsEnteredBeforeThem()
     {
-        using (var db = new TestDatabase(
+        using (var db = new SchemaDatabase(
             "CREATE TABLE DeptorsDebt (ID uuid PRIMARY KEY, in_report boolean);" +
             "CREATE TABLE ItemList (item_id uuid PRIMARY KEY, is_personal boolean, item_sold boolean, is_sale_paid boolean)"))
         {
@@ -142,7 +141,7 @@ public class RowStepTests
     [Fact]
     public void UsersExchangeFlagsBecomeTheirSettingsAndTheOldColumnsGo()
     {
-        using (var db = new TestDatabase("CREATE TABLE UserList (user_id uuid PRIMARY KEY, data_exchange_settings text, download_efrsb_messages boolean, " +
+        using (var db = new SchemaDatabase("CREATE TABLE UserList (user_id uuid PRIMARY KEY, data_exchange_settings text, download_efrsb_messages boolean, " +
             "send_court_dates_to_google_calendar boolean, should_save_claims boolean, skip_claims_without_contact_data boolean)"))
         {
             Guid user = Guid.NewGuid();
@@ -163,7 +162,7 @@ public class RowStepTests
     [Fact]
     public void TasksWithoutAnEndEndWhenTheyStart()
     {
-        using (var db = new TestDatabase("CREATE TABLE Appointments (appointment_id uuid PRIMARY KEY, appointment_date timestamp, appointment_end_date timestamp)"))
+        using (var db = new SchemaDatabase("CREATE TABLE Appointments (appointment_id uuid PRIMARY KEY, appointment_date timestamp, appointment_end_date timestamp)"))
         {
             db.Execute("INSERT INTO Appointments VALUES (gen_random_uuid(), '2020-05-01 10:00', NULL), (gen_random_uuid(), '2020-05-02 10:00', '2020-05-03 18:00')");
 
@@ -178,7 +177,7 @@ public class RowStepTests
     [Fact]
     public void SoldReceivablesTakeTheirPriceFromTheSaleJsonAndNullSumsBecomeZero()
     {
-        using (var db = new TestDatabase(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql"))))
+        using (var db = new SchemaDatabase())
         {
             Guid sold = Guid.NewGuid(), unsold = Guid.NewGuid();
             db.Execute("INSERT INTO DeptorsDebt (ID, debt_sale, analyse_revision) VALUES (@p0, '{\"isSold\":true,\"soldSum\":\"1500\"}', '3'), (@p1, '{\"isSold\":false,\"soldSum\":\"\"}', NULL)", sold, unsold);
@@ -195,7 +194,7 @@ public class RowStepTests
     [Fact]
     public void AnalysisJsonMovesToItsColumnsAndWrittenOffReceivablesWithARequestGetTheirLetterAndDebitedSum()
     {
-        using (var db = new TestDatabase(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql"))))
+        using (var db = new SchemaDatabase())
         {
             Guid id = Guid.NewGuid();
             db.Execute("INSERT INTO DeptorsDebt (ID, Summ, DebtStatus, has_request, analyse_data) VALUES (@p0, 700, 2, TRUE, " +

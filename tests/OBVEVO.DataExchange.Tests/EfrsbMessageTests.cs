@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Reflection;
-using Npgsql;
 using OBVEVO.Data;
 using OBVEVO.DataExchange;
 using Xunit;
@@ -46,13 +44,6 @@ public class EfrsbMessageTests : IDisposable
         _db.Insert("ElrolorMessages", ("debtor_id", _debtorId), ("revision", 1), ("publish_date", new DateTime(2024, 3, 15, 10, 0, 0)),
             ("message_type", messageType), ("message_number", number), ("message_guid", _messageGuid), ("arbitral_decree_type", decreeType), ("body", body));
 
-    object Scalar(string sql)
-    {
-        using (var conn = _db.Open())
-        using (var cmd = new NpgsqlCommand(sql, conn))
-            return cmd.ExecuteScalar();
-    }
-
     void RunStep(string type, string method)
     {
         Action<string> none = _ => { }, error = _errors.Add;
@@ -70,10 +61,10 @@ public class EfrsbMessageTests : IDisposable
 
         RunStep("ClaimInclusionEstimates.EfrsbMessageSync", "ApplyProcedureStartMessages");
 
-        Assert.Equal("1001", Scalar("SELECT message_number FROM EfrsbDemand"));
-        Assert.Equal(_messageGuid, Scalar("SELECT message_efrsb_identity FROM EfrsbDemand"));
-        Assert.Equal("1001", Scalar("SELECT fedresurs_number FROM ManagerProcedure"));
-        Assert.Equal(new DateTime(2024, 3, 15, 10, 0, 0), Scalar("SELECT fedresurs_date FROM ManagerProcedure"));
+        Assert.Equal("1001", _db.Scalar("SELECT message_number FROM EfrsbDemand"));
+        Assert.Equal(_messageGuid, _db.Scalar("SELECT message_efrsb_identity FROM EfrsbDemand"));
+        Assert.Equal("1001", _db.Scalar("SELECT fedresurs_number FROM ManagerProcedure"));
+        Assert.Equal(new DateTime(2024, 3, 15, 10, 0, 0), _db.Scalar("SELECT fedresurs_date FROM ManagerProcedure"));
     }
 
     [Fact]
@@ -86,11 +77,11 @@ public class EfrsbMessageTests : IDisposable
 
         RunStep("ClaimInclusionEstimates.EfrsbMessageSync", "ApplyMeetingMessages");
 
-        var json = (string)Scalar("SELECT json FROM Assembly");
+        var json = (string)_db.Scalar("SELECT json FROM Assembly");
         // The results number joins the announcement's number the meeting already had.
         Assert.Contains("\"номерСообщенияОРезультатахЕФРСБ\":\"1002\"", json);
         Assert.Contains("\"номерСообщенияЕФРСБ\":\"900\"", json);
-        Assert.Equal("1002", Scalar("SELECT message_number FROM EfrsbDemand"));
+        Assert.Equal("1002", _db.Scalar("SELECT message_number FROM EfrsbDemand"));
     }
 
     /// <summary>The creditor's claim of the registry whose notice (item_id) the demand is; INN 7701000001.</summary>
@@ -119,11 +110,11 @@ public class EfrsbMessageTests : IDisposable
             "<ReceivingCreditorDemand2><Demands><Demand><DateReceived>2024-02-20T00:00:00</DateReceived>" +
             "<Creditor><Inn>7701000001</Inn></Creditor><Sum>5000</Sum></Demand></Demands></ReceivingCreditorDemand2>"));
 
-        SettingsFor(_db);
+        _db.WriteSettings();
         RunStep("ClaimInclusionEstimates.ReceivingDemandProcessor", "ProcessReceivingDemands");
 
-        Assert.Equal("1003", Scalar("SELECT message_number FROM EfrsbDemand"));
-        Assert.Equal(_messageGuid, Scalar("SELECT message_efrsb_identity FROM EfrsbDemand"));
+        Assert.Equal("1003", _db.Scalar("SELECT message_number FROM EfrsbDemand"));
+        Assert.Equal(_messageGuid, _db.Scalar("SELECT message_efrsb_identity FROM EfrsbDemand"));
     }
 
     [Fact]
@@ -135,30 +126,16 @@ public class EfrsbMessageTests : IDisposable
         Message("CreditorsDemandRegistered", "1005", body: Body(_messageGuid, Registered("SecondQueue")));
         Message("CreditorsDemandRegistered", "1004", body: Body(_messageGuid, Registered("ThirdQueue")));
 
-        SettingsFor(_db);
+        _db.WriteSettings();
         RunStep("ClaimReceiptEstimates.DemandMessageLinker", "Run");
 
-        Assert.Equal("1004", Scalar("SELECT message_number FROM EfrsbDemand"));
-        Assert.Equal(_messageGuid, Scalar("SELECT message_efrsb_identity FROM EfrsbDemand"));
+        Assert.Equal("1004", _db.Scalar("SELECT message_number FROM EfrsbDemand"));
+        Assert.Equal(_messageGuid, _db.Scalar("SELECT message_efrsb_identity FROM EfrsbDemand"));
     }
 
     static string Registered(string queue) =>
         "<CreditorsDemandRegistered><Demands><Demand><DateRegistered>2024-02-28T00:00:00</DateRegistered>" +
         $"<Creditor><Inn>7701000001</Inn></Creditor><Queue><Code>{queue}</Code></Queue></Demand></Demands></CreditorsDemandRegistered>";
-
-    /// <summary>The user's settings.config (under a temporary APPDATA) naming the test database, which these steps open themselves.</summary>
-    static void SettingsFor(SchemaDatabase db)
-    {
-        string name;
-        using (var conn = db.Open()) name = conn.Database;
-        string Env(string key, string fallback) => Environment.GetEnvironmentVariable(key) ?? fallback;
-        var folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), name, "EvvoTo", "AMA"));
-        Environment.SetEnvironmentVariable("APPDATA", folder.Parent.Parent.FullName);
-        File.WriteAllText(Path.Combine(folder.FullName, "settings.config"),
-            $"<?xml version=\"1.0\" encoding=\"utf-8\"?><Settings><DBTYPE>PG</DBTYPE><DBSERVER>{Env("AMA_TEST_PGHOST", "localhost")}</DBSERVER>" +
-            $"<DBPORT>{Env("AMA_TEST_PGPORT", "5432")}</DBPORT><DBNAME>{name}</DBNAME><DBUSER>{Env("AMA_TEST_PGUSER", "postgres")}</DBUSER>" +
-            $"<DBPASSWORD>{Env("AMA_TEST_PGPASSWORD", "postgres")}</DBPASSWORD><SSL>False</SSL></Settings>");
-    }
 
     public void Dispose()
     {

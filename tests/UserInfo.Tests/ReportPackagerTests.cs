@@ -9,13 +9,14 @@ using Xunit;
 /// The support-diagnostics packager, started as the program starts UserInfo.exe, over a database
 /// made from the schema.
 /// </summary>
-public class ReportPackagerTests : IClassFixture<GartaroDatabase>
+public class ReportPackagerTests : IClassFixture<SchemaDatabase>
 {
-    readonly GartaroDatabase _db;
+    readonly SchemaDatabase _db;
 
-    public ReportPackagerTests(GartaroDatabase db)
+    public ReportPackagerTests(SchemaDatabase db)
     {
         _db = db;
+        _db.WriteSettings();
     }
 
     [Fact]
