@@ -1,9 +1,7 @@
 using System;
-using System.IO;
 using System.Linq;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
-using Npgsql;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using OBVEVO.Domain.CreditorMeetings;
@@ -14,63 +12,27 @@ using Xunit;
 namespace OBVEVO.Model.Tests
 {
     /// <summary>
-    /// A creditors' meeting of a procedure in a database made from Schema/ama-pg.sql (server from
-    /// AMA_TEST_PGHOST/PORT/USER/PASSWORD, defaults localhost/5432/postgres/postgres; one new
-    /// database per test, dropped afterwards).
+    /// A creditors' meeting of a procedure in a database made from the schema, one per test.
     /// </summary>
     public class MeetingAgendaTests : IDisposable
     {
-        private readonly string _database = "ama_test_" + Guid.NewGuid().ToString("N");
+        private readonly SchemaDatabase _db = new SchemaDatabase();
         private readonly Guid _manProcId = Guid.NewGuid();
         private readonly Guid _managerId = Guid.NewGuid();
         private readonly Guid _deptorId = Guid.NewGuid();
 
-        private static string Env(string name, string defaultValue)
-        {
-            var value = Environment.GetEnvironmentVariable(name);
-            return string.IsNullOrEmpty(value) ? defaultValue : value;
-        }
-
-        private static string ConnectionString(string database) => new NpgsqlConnectionStringBuilder
-        {
-            Host = Env("AMA_TEST_PGHOST", "localhost"), Port = int.Parse(Env("AMA_TEST_PGPORT", "5432")),
-            Username = Env("AMA_TEST_PGUSER", "postgres"), Password = Env("AMA_TEST_PGPASSWORD", "postgres"),
-            Database = database, Pooling = false
-        }.ToString();
-
-        private static void Execute(NpgsqlConnection connection, string sql, params object[] values)
-        {
-            using (var command = new NpgsqlCommand(sql, connection))
-            {
-                for (int i = 0; i < values.Length; i++) command.Parameters.AddWithValue("p" + i, values[i]);
-                command.ExecuteNonQuery();
-            }
-        }
-
         public MeetingAgendaTests()
         {
-            using (var server = new NpgsqlConnection(ConnectionString("postgres")))
-            {
-                server.Open();
-                Execute(server, "CREATE DATABASE " + _database);
-            }
-            var connection = new NpgsqlConnection(ConnectionString(_database));
-            connection.Open();
-            DB.g_Connection = connection;
-            Execute(connection, File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "Schema", "ama-pg.sql")));
-            Execute(connection, "INSERT INTO Deptor (deptor_id, name) VALUES (@p0, @p1)", _deptorId, "ООО \"Ромашка\"");
-            Execute(connection, "INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, closed) VALUES (@p0, @p1, @p2, @p3, false)",
+            DB.g_Connection = _db.Connection;
+            _db.Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, @p1)", _deptorId, "ООО \"Ромашка\"");
+            _db.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, closed) VALUES (@p0, @p1, @p2, @p3, false)",
                 _manProcId, _managerId, DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), _deptorId);
         }
 
         public void Dispose()
         {
             DB.CloseDatabaseConnection();
-            using (var server = new NpgsqlConnection(ConnectionString("postgres")))
-            {
-                server.Open();
-                Execute(server, "DROP DATABASE IF EXISTS " + _database + " WITH (FORCE)");
-            }
+            _db.Dispose();
         }
 
         [Fact]
@@ -100,9 +62,9 @@ namespace OBVEVO.Model.Tests
             Assert.Contains("Выбор реестродержателя", procedures.ToString());
             Assert.True((bool)procedures[_manProcId.ToString()]["текущая"]);
 
-            Execute((NpgsqlConnection)DB.g_Connection, "UPDATE Assembly SET post_index = '101000' WHERE assembly_id = @p0", meeting.Id);
-            Execute((NpgsqlConnection)DB.g_Connection, "INSERT INTO Manager (manager_id, lastname, firstname, middlename, a_city) VALUES (@p0, 'Иванов', 'Иван', 'Иванович', 'Тверь')", _managerId);
-            Execute((NpgsqlConnection)DB.g_Connection, "UPDATE Deptor SET city = 'Москва', a_address = 'ул. Ленина, д. 1' WHERE deptor_id = @p0", _deptorId);
+            _db.Execute("UPDATE Assembly SET post_index = '101000' WHERE assembly_id = @p0", meeting.Id);
+            _db.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename, a_city) VALUES (@p0, 'Иванов', 'Иван', 'Иванович', 'Тверь')", _managerId);
+            _db.Execute("UPDATE Deptor SET city = 'Москва', a_address = 'ул. Ленина, д. 1' WHERE deptor_id = @p0", _deptorId);
             var meetings = JObject.Parse(JsonDBFactory.GetProcedureAgendaFull(_manProcId));
             Assert.Equal("Тверь Иванов И.И.", (string)meetings[meeting.Id.ToString()]["управляющий"]);
             Assert.Equal("Москва", (string)meetings[meeting.Id.ToString()]["город"]);
@@ -115,16 +77,15 @@ namespace OBVEVO.Model.Tests
         [Fact]
         public void ABuildersNoticeListHoldsItsHousingCreditors()
         {
-            var connection = (NpgsqlConnection)DB.g_Connection;
-            Execute(connection, "UPDATE Deptor SET category = @p0 WHERE deptor_id = @p1", DeptorBO.BuilderCategory, _deptorId);
+            _db.Execute("UPDATE Deptor SET category = @p0 WHERE deptor_id = @p1", DeptorBO.BuilderCategory, _deptorId);
             var contactId = Guid.NewGuid();
             var registryId = Guid.NewGuid();
             // As the contact form saves a person: the postal address left empty.
-            Execute(connection, "INSERT INTO Contact (contact_id, type_id, lastname, firstname, middlename, region1, post_index, city, a_address, region2, post_index2, city2, a_address2) " +
+            _db.Execute("INSERT INTO Contact (contact_id, type_id, lastname, firstname, middlename, region1, post_index, city, a_address, region2, post_index2, city2, a_address2) " +
                 "VALUES (@p0, @p1, 'Петров', 'Пётр', 'Петрович', 'Москва', '101000', 'Москва', 'ул. Ленина, д. 1', '', '', '', '')", contactId, DBCommon.GetGuid(DBCommon.ContactType.Person));
-            Execute(connection, "INSERT INTO CreditorRegistry (registry_id, root_id, manproc_id, contact_id, queue, part, date_in) VALUES (@p0, @p0, @p1, @p2, 100, 1, @p3)",
+            _db.Execute("INSERT INTO CreditorRegistry (registry_id, root_id, manproc_id, contact_id, queue, part, date_in) VALUES (@p0, @p0, @p1, @p2, 100, 1, @p3)",
                 registryId, _manProcId, contactId, new DateTime(2024, 1, 10));
-            Execute(connection, "INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, root_id, claim, building_sum, date_in, include, status, is_archive) VALUES (@p0, @p1, @p2, @p0, 'Квартира № 5', 2500000, @p3, true, 0, false)",
+            _db.Execute("INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, root_id, claim, building_sum, date_in, include, status, is_archive) VALUES (@p0, @p1, @p2, @p0, 'Квартира № 5', 2500000, @p3, true, 0, false)",
                 Guid.NewGuid(), registryId, _manProcId, new DateTime(2024, 1, 10));
 
             var members = JArray.Parse(JsonDBFactory.GetCreditorsBuildersForNotification(_manProcId, new DateTime(2024, 3, 1)));

@@ -1,7 +1,5 @@
 using System;
-using System.IO;
 using System.Linq;
-using Npgsql;
 using SELRERA.BLL;
 using Xunit;
 
@@ -18,43 +16,19 @@ public class DuplicateSearchTests
         public override bool Ssl { get; set; }
     }
 
-    private static string Env(string name, string fallback) => Environment.GetEnvironmentVariable(name) ?? fallback;
-
     [Fact]
     public void ContactsAreFoundByNameWordsAndByInn()
     {
-        var info = new PgConnection
+        using (var db = new SchemaDatabase())
         {
-            DbServer = Env("AMA_TEST_PGHOST", "localhost"),
-            DbPort = Env("AMA_TEST_PGPORT", "5432"),
-            DbUser = Env("AMA_TEST_PGUSER", "postgres"),
-            DbPassword = Env("AMA_TEST_PGPASSWORD", "postgres"),
-            DbName = "selrera_" + Guid.NewGuid().ToString("N")
-        };
-        var admin = $"Host={info.DbServer};Port={info.DbPort};Username={info.DbUser};Password={info.DbPassword};Database=postgres;Pooling=false";
-        using (var c = new NpgsqlConnection(admin)) { c.Open(); new NpgsqlCommand($"CREATE DATABASE {info.DbName}", c).ExecuteNonQuery(); }
-        try
-        {
-            using (var c = new NpgsqlConnection(admin.Replace("Database=postgres", "Database=" + info.DbName)))
-            {
-                c.Open();
-                new NpgsqlCommand(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "ama-pg.sql")), c).ExecuteNonQuery();
-                void Contact(string last, string first, string inn, Guid type)
-                {
-                    var cmd = new NpgsqlCommand("INSERT INTO Contact (contact_id, lastname, firstname, inn, type_id) VALUES (@id, @l, @f, @i, @t)", c);
-                    cmd.Parameters.AddWithValue("id", Guid.NewGuid());
-                    cmd.Parameters.AddWithValue("l", last);
-                    cmd.Parameters.AddWithValue("f", first);
-                    cmd.Parameters.AddWithValue("i", inn);
-                    cmd.Parameters.AddWithValue("t", type);
-                    cmd.ExecuteNonQuery();
-                }
-                var person = Guid.Parse("00000001-0000-0000-0000-000000000000");
-                Contact("Иванов", "Пётр", "500100732259", person);
-                Contact("Иванов", "Павел", "500100732260", person);
-                Contact("Петров", "Иван", "7707083893", Guid.Parse("00000002-0000-0000-0000-000000000000"));
-            }
+            var person = Guid.Parse("00000001-0000-0000-0000-000000000000");
+            void Contact(string last, string first, string inn, Guid type) =>
+                db.Insert("Contact", ("contact_id", Guid.NewGuid()), ("lastname", last), ("firstname", first), ("inn", inn), ("type_id", type));
+            Contact("Иванов", "Пётр", "500100732259", person);
+            Contact("Иванов", "Павел", "500100732260", person);
+            Contact("Петров", "Иван", "7707083893", Guid.Parse("00000002-0000-0000-0000-000000000000"));
 
+            var info = new PgConnection { DbServer = SchemaDatabase.Host, DbPort = SchemaDatabase.Port, DbUser = SchemaDatabase.User, DbPassword = SchemaDatabase.Password, DbName = db.Name };
             using (var service = new DbServiceManager(info, SELRERA.DB.DbTypes.PostgreSql))
             {
                 var byName = service.FindContactsByTerm("Иванов").ToList();
@@ -69,11 +43,6 @@ public class DuplicateSearchTests
                 Assert.Equal("Петров", Assert.Single(byInn).LastName);
                 Assert.Empty(service.FindContactsByTerm("770708"));
             }
-        }
-        finally
-        {
-            NpgsqlConnection.ClearAllPools();
-            using (var c = new NpgsqlConnection(admin)) { c.Open(); new NpgsqlCommand($"DROP DATABASE IF EXISTS {info.DbName} WITH (FORCE)", c).ExecuteNonQuery(); }
         }
     }
 }

@@ -14,26 +14,19 @@ namespace valvinia.Tests
     /// (134) into the module's own AppDomain and back to the host bind over a database made from
     /// the program's schema.
     /// </summary>
-    public class HostBindsTests : IClassFixture<PgDatabase>
+    public class HostBindsTests : IClassFixture<SchemaDatabase>
     {
-        readonly PgDatabase m_db;
+        readonly SchemaDatabase m_db;
         readonly List<DMStatisticSections> m_sent = new List<DMStatisticSections>();
 
-        public HostBindsTests(PgDatabase db)
+        public HostBindsTests(SchemaDatabase db)
         {
             m_db = db;
             var dir = Path.GetDirectoryName(new Uri(typeof(HostBindsTests).Assembly.CodeBase).LocalPath);
-            // the tables these binds read, as the program's schema declares them
-            var schema = File.ReadAllText(Path.Combine(dir, "ama-pg.sql"));
-            foreach (var table in new[] { "ProcedureList", "Manager", "Deptor", "ManagerProcedure" })
-            {
-                var start = schema.IndexOf("CREATE TABLE " + table + " (");
-                PgDatabase.Execute(db.ConnectionString, "DROP TABLE IF EXISTS " + table + "; " + schema.Substring(start, schema.IndexOf("\n);", start) + 3 - start));
-            }
             for (var up = dir; up != null; up = Path.GetDirectoryName(up))
                 if (File.Exists(Path.Combine(up, "bin", "modules", "modules.json"))) { Modules.set_path(Path.Combine(up, "bin", "modules")); break; }
-            PgDatabase.Execute(db.ConnectionString, @"
-                delete from ManagerProcedure; delete from Deptor; delete from Manager;
+            db.Execute(@"
+                delete from ManagerProcedure; delete from Deptor; delete from Manager; delete from ProcedureList where procedure_id = '7a000000-0000-0000-0000-000000000001';
                 insert into ProcedureList (procedure_id, name, shortname) values
                   ('7a000000-0000-0000-0000-000000000001', 'Реализация имущества гражданина', 'РИ');
                 insert into Manager (manager_id, inn, lastname, firstname, middlename, snils, email, phone, elrolor_regnum,

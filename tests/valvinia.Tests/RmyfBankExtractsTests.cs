@@ -8,14 +8,14 @@ namespace valvinia.Tests
 {
     /// <summary>
     /// The bank statements page of amod.rmyf: its actions go through rmyf.ForScripting to the
-    /// module backend over a database that the module's own migrations create.
+    /// module backend over the program's database, where the module's own migrations add its tables.
     /// </summary>
-    public class RmyfBankExtractsTests : IClassFixture<PgDatabase>
+    public class RmyfBankExtractsTests : IClassFixture<SchemaDatabase>
     {
-        readonly PgDatabase m_db;
+        readonly SchemaDatabase m_db;
         readonly HostBind m_host = new HostBind();
 
-        public RmyfBankExtractsTests(PgDatabase db)
+        public RmyfBankExtractsTests(SchemaDatabase db)
         {
             m_db = db;
             // the module registers its jqgrid query builders when the host first creates it
@@ -23,7 +23,7 @@ namespace valvinia.Tests
             valvinia.mod.rmyf.Migration.актуализировать_схему_базы_данных(db.ConnectionString);
             // a second run finds migration 001 recorded and does nothing
             valvinia.mod.rmyf.Migration.актуализировать_схему_базы_данных(db.ConnectionString);
-            PgDatabase.Execute(db.ConnectionString, @"
+            db.Execute(@"
                 delete from rmyf_bextract; delete from rmyf_debtor; delete from rmyf_manager;
                 insert into rmyf_manager (id_Manager, INN, LastName) values (1, '770000000001', 'Петров');
                 insert into rmyf_debtor (id_Debtor, INN, LastName, FirstName, MiddleName) values (1, '500100732259', 'Иванов', 'Иван', 'Иванович'), (2, '500100732260', 'Сидоров', 'Пётр', 'Ильич');
@@ -80,7 +80,7 @@ namespace valvinia.Tests
             System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("ru-RU");
             try
             {
-                PgDatabase.Execute(m_db.ConnectionString, "delete from rmyf_bextract; delete from rmyf_debtor; delete from rmyf_manager;");
+                m_db.Execute("delete from rmyf_bextract; delete from rmyf_debtor; delete from rmyf_manager;");
                 Guid debtor = Guid.NewGuid(), manager = Guid.NewGuid();
                 m_host.Statements = new List<valvinia.mod.rmyf.Параметры_выписки> { new valvinia.mod.rmyf.Параметры_выписки {
                     Номер_расчётного_счёта = "40817810000000000009",
