@@ -91,11 +91,6 @@ Public Class MainWindowTests
         Assert.Equal(String.Format("Окончание процедуры {0:dd.MM.yyyy} — ООО Ромашка", Date.Today.AddDays(2)), message.title)
     End Sub
 
-    <Fact>
-    Public Sub TheWordAddinInstallerStandsBesideTheProgram()
-        Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(GetType(OfficeAddinInstaller).Assembly.Location), "AMAOfficeAddinInstaller.exe")))
-    End Sub
-
     Public Sub Dispose() Implements IDisposable.Dispose
         WorkspaceState.CurrentUser = Nothing
         WorkspaceState.CurrentManagerId = Guid.Empty

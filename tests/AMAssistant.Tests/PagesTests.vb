@@ -1,20 +1,25 @@
+Imports System.Reflection
+Imports ManagerProcedureForms
+
 ''' <summary>
-''' The web pages the program's own code opens by a name of its own under OBVEVO.WebForms' PathHelper.FormsPath
-''' (html/Forms beside the program): the monitoring window (UCProcedureSelector), the SRO dialog
-''' (SroPropsForm), the trading platform's error page (Auction2ContentView, ElectroSKContentView, WebView2ContentBase,
-''' BaseWebView2SectionView), the postal tab (ApiTabControl), the procedure's extensions (ProcedureContinueHistoryForm),
-''' the certificate choice (AssemblyContentView, PacketRequestBridge) and the end of a registration (ProcedureFinishForm).
+''' The web pages the program's own code opens by name under OBVEVO.WebForms' PathHelper.FormsPath (html/Forms beside
+''' the program): the monitoring window (UCProcedureSelector), the SRO dialog (SroPropsForm), the trading platform's
+''' error page (Auction2ContentView, ElectroSKContentView, WebView2ContentBase, BaseWebView2SectionView), the postal tab
+''' (ApiTabControl), the procedure's extensions (ProcedureContinueHistoryForm), the certificate choice
+''' (AssemblyContentView, PacketRequestBridge), the end of a registration (ProcedureFinishForm), and the pages of 088 and
+''' 115 that the program points there (MailInController's marks, DebtorForm's relative); and the Word add-in's installer,
+''' which OfficeAddinInstaller starts from beside the program.
 ''' </summary>
 Public Class PagesTests
 
     <Fact>
-    Public Sub EveryPageTheProgramOpensIsInItsBuildOutput()
+    Public Sub EveryFileTheProgramOpensIsInItsBuildOutput()
         Dim pages = {"monitoring_procedures.index.html", "sro_props.index.html", "retp_errors.index.html",
             "apiTab.index.html", "procedureContinueHistoryPerson.index.html", "digitalSignature\index.html",
-            "CreateProcedure/index.finish.html"}
-        Dim missing = pages.Where(Function(page) Not File.Exists(Path.Combine(OBVEVO.WebForms.Helpers.PathHelper.FormsPath, page) _
-            .Replace("\"c, Path.DirectorySeparatorChar))).ToList()
-        Assert.Empty(missing)
+            "CreateProcedure/index.finish.html", "mailMark.index.html", "relativeProps.index.html"}
+        Dim files = pages.Select(Function(page) Path.Combine(OBVEVO.WebForms.Helpers.PathHelper.FormsPath, page)).Append(
+            CStr(GetType(OfficeAddinInstaller).GetMethod("GetNativeInstallerPath", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)))
+        Assert.Empty(files.Where(Function(name) Not File.Exists(name.Replace("\"c, Path.DirectorySeparatorChar))))
     End Sub
 
 End Class

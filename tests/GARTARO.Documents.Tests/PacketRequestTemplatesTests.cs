@@ -6,15 +6,16 @@ using GARTARO.Documents.Factory;
 using Xunit;
 
 /// <summary>
-/// The packet request templates ship in the build output under the root the program hands the providers
-/// (html/Forms/Documents/Templates): the shared header and styles and a body for every request type, person and procedure.
+/// The packet request templates ship in the build output under the root the program's bridge hands the providers
+/// (GetHtmlTemplatesDefaultPath: PathHelper.GetPath("Documents\Templates")): the shared header and styles and a body for
+/// every request type, person and procedure.
 /// </summary>
 public class PacketRequestTemplatesTests
 {
     [Fact]
     public void Every_request_type_has_its_body_for_each_person_and_procedure_in_the_build_output()
     {
-        var root = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "html", "Forms", "Documents", "Templates");
+        var root = OBVEVO.Domain.Web.PathHelper.GetPath(@"Documents\Templates").Replace('\\', Path.DirectorySeparatorChar);
         var orgs = new RegulationOrgTemplateProviderCreator().CreateTemplateProvider(root);
         var banks = new BankTemplateProviderCreator().CreateTemplateProvider(root);
         Assert.NotEmpty(orgs.Header);

@@ -6,12 +6,12 @@ public class PagesTests
 {
     /// <summary>
     /// The tool's forms (FormMailList, FormMailProps, FormMailAdditionalProps) and ZipController's signature dialog load
-    /// html/mirenor.app/index.html under the program's base folder (Settings.WebFormRootHtmlPath), where the tool's
-    /// build output puts it, also beside these tests.
+    /// mirenor.app/index.html under Settings.WebFormRootHtmlPath, where the tool's build output puts it.
     /// </summary>
     [Fact]
     public void ThePageTheFormsOpenIsInTheBuildOutput()
     {
-        Assert.True(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "html", "mirenor.app", "index.html")));
+        var root = (string)Type.GetType("MIRENOR.App.Settings, MIRENOR.App", true).GetProperty("WebFormRootHtmlPath").GetValue(null);
+        Assert.True(File.Exists(Path.Combine(root, "mirenor.app", "index.html")));
     }
 }
