@@ -15,20 +15,6 @@ Public Class InventoryParseTests
         File.Delete(_file)
     End Sub
 
-    ''' <summary>Writes the rows (from row 1, column 1) into a one-sheet workbook.</summary>
-    Private Sub WriteSheet(ParamArray rows As Object()())
-        Dim app As New Excel.ApplicationClass()
-        Dim book As Excel.Workbook = app.Workbooks.Add()
-        Dim sheet As Excel.Worksheet = CType(book.Sheets(1), Excel.Worksheet)
-        For r As Integer = 0 To rows.Length - 1
-            For c As Integer = 0 To rows(r).Length - 1
-                If rows(r)(c) IsNot Nothing Then sheet.Cells(r + 1, c + 1) = rows(r)(c)
-            Next
-        Next
-        book.SaveAs(_file)
-        book.Close()
-    End Sub
-
     Private Shared Function ReadAll(parser As ILineParser) As List(Of IKmItem)
         Dim items As New List(Of IKmItem)
         Do
@@ -40,7 +26,7 @@ Public Class InventoryParseTests
 
     <Fact>
     Public Sub FixedAssetsFormReadsUnderItsTwoRowHeaderAndSkipsARowWithoutInventoryNumber()
-        WriteSheet(
+        ExcelSheet.Write(_file,
             New Object() {"Инвентаризационная опись основных средств"},
             New Object() {},
             New Object() {"№ п/п", "Наименование, назначение и краткая характеристика объекта", "Год выпуска", "Номер", Nothing, "Фактическое наличие", Nothing, "По данным бухгалтерского учета", Nothing},
@@ -78,7 +64,7 @@ Public Class InventoryParseTests
 
     <Fact>
     Public Sub MaterialsFormIsNotTakenForFixedAssetsAndKeepsItsCodeInTheComment()
-        WriteSheet(
+        ExcelSheet.Write(_file,
             New Object() {"Наименование", "Номенклатурный номер", "Единица измерения", "Количество по данным бухгалтерского учета", "Сумма по данным бухгалтерского учета"},
             New Object() {"Цемент М500", "10.01.0007", "т", 12, 84000},
             New Object() {"Кирпич", "10.01.0011", "шт", "1 200", "18 600,5"})
@@ -98,7 +84,7 @@ Public Class InventoryParseTests
 
     <Fact>
     Public Sub DebtWithAWrongSumIsAFormatError()
-        WriteSheet(
+        ExcelSheet.Write(_file,
             New Object() {"Наименование дебитора", "ИНН", "Адрес", "Счет", "Сумма задолженности", "Дата"},
             New Object() {"ООО Ромашка", "7701234567", "Москва", "62.01", 125000, "01.02.2023"},
             New Object() {"ИП Петров", Nothing, Nothing, "76", "сто тысяч", Nothing})

@@ -1,7 +1,6 @@
 Imports System.Threading
 Imports OBVEVO.Data
 Imports OBVEVO.Interop
-Imports XL = Microsoft.Office.Interop.Excel
 
 ''' <summary>
 ''' The import of creditors from a claims register in Excel (ImportCreditor, as the creditor import
@@ -14,22 +13,9 @@ Public Class CreditorExcelImportTests
     Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _file As String = Path.Combine(Path.GetTempPath(), "register-" & Guid.NewGuid().ToString("N") & ".xlsx")
 
-    Private Sub WriteSheet(ParamArray rows As Object()())
-        Dim app As New XL.ApplicationClass()
-        Dim book As XL.Workbook = app.Workbooks.Add()
-        Dim sheet As XL.Worksheet = CType(book.Sheets(1), XL.Worksheet)
-        For r As Integer = 0 To rows.Length - 1
-            For c As Integer = 0 To rows(r).Length - 1
-                If rows(r)(c) IsNot Nothing Then sheet.Cells(r + 1, c + 1) = rows(r)(c)
-            Next
-        Next
-        book.SaveAs(_file)
-        book.Close()
-    End Sub
-
     <Fact>
     Public Sub CreditorsOfTableOneBecomeContactsOnceByName()
-        WriteSheet(
+        ExcelSheet.Write(_file,
             New Object() {"Реестр требований кредиторов"},
             New Object() {"Таблица 1"},
             New Object() {"№п/п", "Дата внесения записи о кредиторе", "№ кредитора по реестру", "Ф.И.О. кредитора", "Паспортные данные", "Адрес для направления почтовых уведомлений", "Банковские реквизиты", "Отметка о внесении изменений"},

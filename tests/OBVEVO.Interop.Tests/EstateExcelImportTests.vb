@@ -1,6 +1,5 @@
 Imports OBVEVO.Data
 Imports OBVEVO.Interop
-Imports XL = Microsoft.Office.Interop.Excel
 
 ''' <summary>
 ''' The estate import from an Excel inventory form (ImportController with the fixed-assets parser)
@@ -13,22 +12,9 @@ Public Class EstateExcelImportTests
     Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _file As String = Path.Combine(Path.GetTempPath(), "estate-" & Guid.NewGuid().ToString("N") & ".xlsx")
 
-    Private Sub WriteSheet(ParamArray rows As Object()())
-        Dim app As New XL.ApplicationClass()
-        Dim book As XL.Workbook = app.Workbooks.Add()
-        Dim sheet As XL.Worksheet = CType(book.Sheets(1), XL.Worksheet)
-        For r As Integer = 0 To rows.Length - 1
-            For c As Integer = 0 To rows(r).Length - 1
-                If rows(r)(c) IsNot Nothing Then sheet.Cells(r + 1, c + 1) = rows(r)(c)
-            Next
-        Next
-        book.SaveAs(_file)
-        book.Close()
-    End Sub
-
     <Fact>
     Public Sub FixedAssetsFormIsImportedIntoTheChosenGroupAndNotTwiceByInventoryNumber()
-        WriteSheet(
+        ExcelSheet.Write(_file,
             New Object() {"Инвентаризационная опись основных средств"},
             New Object() {"№ п/п", "Наименование, назначение и краткая характеристика объекта", "Год выпуска", "Номер", Nothing, "Фактическое наличие", Nothing, "По данным бухгалтерского учета", Nothing},
             New Object() {Nothing, Nothing, Nothing, "инвентарный", "заводской", "количество", "стоимость, руб.", "количество", "стоимость, руб."},
