@@ -8,20 +8,15 @@ using GARTARO.NameDeclension.Data;
 using OBVEVO.Domain.Declension;
 using Xunit;
 
-public class DatabaseJobTests : IDisposable
+public class DatabaseJobTests : IClassFixture<SchemaDatabase>
 {
-    // The tables these jobs write, as their SQL names them.
-    readonly SchemaDatabase _db = new SchemaDatabase(
-        "CREATE TABLE Logs (logs_id uuid PRIMARY KEY, date_change timestamp, act_event text, author uuid, manproc_id uuid, " +
-        "description text, name_section text, id_record uuid, name_table text, file_path text); " +
-        "CREATE TABLE NameDeclension (declension_id uuid PRIMARY KEY, json text)");
+    readonly SchemaDatabase _db;
 
-    public DatabaseJobTests()
+    public DatabaseJobTests(SchemaDatabase db)
     {
+        _db = db;
         _db.WriteSettings();
     }
-
-    public void Dispose() => _db.Dispose();
 
     [Fact]
     public void Connection_by_settings_file_opens_the_PostgreSQL_database_it_names()
