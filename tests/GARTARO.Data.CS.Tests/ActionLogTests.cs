@@ -6,7 +6,7 @@ using OBVEVO.Data.BO;
 using Xunit;
 
 /// <summary>
-/// An entry that 069's action journal writes (its given SQL) is read back by the data layer's journal with its author.
+/// An entry that 069's action journal writes with its own SQL is read back by the data layer's journal with its author.
 /// </summary>
 public class ActionLogTests : IClassFixture<SchemaDatabase>
 {

@@ -6,9 +6,8 @@ Imports OBVEVO.Domain
 Imports OBVEVO.Domain.Logs
 
 ''' <summary>
-''' The BOs of the managers, users, procedures and the file store on a PostgreSQL database made
-''' from Schema/ama-pg.sql (server from AMA_TEST_PGHOST/PORT/USER/PASSWORD, defaults
-''' localhost/5432/postgres/postgres), with the file store in a folder of its own.
+''' The BOs of the managers, users, procedures and the file store on a database made from the
+''' schema, with the file store in a folder of its own.
 ''' </summary>
 Public Class PartATests
     Implements IDisposable

@@ -3,7 +3,7 @@ Imports OBVEVO.Data.BO
 
 ''' <summary>
 ''' The creditors' registry and the debtor's lists through the BOs of part B, against a database made
-''' from Schema/ama-pg.sql (one per test, dropped afterwards).
+''' from the schema.
 ''' </summary>
 Public Class PartBTests
     Implements IDisposable

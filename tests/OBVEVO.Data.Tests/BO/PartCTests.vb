@@ -6,9 +6,8 @@ Imports OBVEVO.Data.BO
 Imports OBVEVO.Data.BO.Mail
 
 ''' <summary>
-''' The BOs of correspondence, accounts, meetings, estate and documents on a PostgreSQL database
-''' made from Schema/ama-pg.sql (server from AMA_TEST_PGHOST/PORT/USER/PASSWORD, defaults
-''' localhost/5432/postgres/postgres; one new database per test, dropped afterwards).
+''' The BOs of correspondence, accounts, meetings, estate and documents on a database made from
+''' the schema.
 ''' </summary>
 Public Class PartCTests
     Implements IDisposable

@@ -5,9 +5,8 @@ Imports OBVEVO.Data.BO
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The main BOs through their TableAdapters on DB.g_Connection, against a PostgreSQL database made
-''' from Schema/ama-pg.sql (server from AMA_TEST_PGHOST/PORT/USER/PASSWORD, defaults
-''' localhost/5432/postgres/postgres; one new database per test, dropped afterwards).
+''' The main BOs through their TableAdapters on DB.g_Connection, against a database made from the
+''' schema.
 ''' </summary>
 Public Class BusinessObjectTests
     Implements IDisposable
