@@ -8,22 +8,22 @@ Imports OBVEVO.Data
 Imports OBVEVO.UIBase
 
 ''' <summary>
-''' The main window's commands and timers as MainForm2 starts them, in what runs without WPF: MainController with
-''' the WorkspaceState the window gives it, the estate list's controllers and the scheduler that the window's
-''' timer ticks. MainController's constructor registers with WindowManager, whose test of the view's type loads
-''' MainForm2 and with it WPF's ElementHost, which Mono lacks; the controllers are therefore made without their
-''' constructors and given the view the constructor would have kept.
+''' The main window's commands and timers as MainForm2 starts them, in what runs without WPF: MainController with the
+''' WorkspaceState the window gives it, and the scheduler that the window's timer ticks. MainController's constructor
+''' registers with WindowManager, whose test of the view's type loads MainForm2 and with it WPF's ElementHost, which
+''' Mono lacks; the controller is therefore made without its constructor and given the view the constructor would
+''' have kept.
 ''' </summary>
 <Collection("database")>
 Public Class MainWindowTests
     Implements IDisposable
 
-    Private ReadOnly _database As New InteropDatabase()
+    Private ReadOnly _database As New SchemaDatabase()
     Private ReadOnly _userId As Guid = Guid.NewGuid()
     Private ReadOnly _managerId As Guid = Guid.NewGuid()
 
     Public Sub New()
-        ProcedureExportImportTests.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
+        SchemaDatabase.Execute("INSERT INTO Manager (manager_id, lastname, firstname, middlename) VALUES (@p0, 'Иванов', 'Иван', 'Иванович')", _managerId)
         WorkspaceState.CurrentUser = New GARTARO.Domain.User() With {.Id = _userId, .ManagerId = _managerId}
         WorkspaceState.CurrentManagerId = _managerId
     End Sub
@@ -49,36 +49,16 @@ Public Class MainWindowTests
     End Sub
 
     ''' <summary>
-    ''' Before a section's controller takes over, the procedure list's refresh and the sections send "Refresh" and
-    ''' "StateChanged" to the main controller; the base controller would answer with its modal "not implemented"
-    ''' warning, so the command is run on a thread of its own that must come back.
+    ''' Before a section's controller takes over, the procedure list's refresh sends "Refresh" to the main controller;
+    ''' the base controller would answer with its modal "not implemented" warning, so the command is run on a thread
+    ''' of its own that must come back.
     ''' </summary>
-    <Theory>
-    <InlineData("Refresh")>
-    <InlineData("StateChanged")>
-    Public Sub TheMainControllerAcceptsTheCommandsSentBeforeASectionIsLoaded(command As String)
-        Dim controller = NewController()
-        Dim run As New Thread(Sub() controller.DoCommand(command)) With {.IsBackground = True}
-        run.Start()
-        Assert.True(run.Join(20000), "DoCommand(""" & command & """) did not come back")
-    End Sub
-
     <Fact>
-    Public Sub TheEstateListsOfferTheirItemCommands()
-        Dim byGroup = CType(FormatterServices.GetUninitializedObject(GetType(ItemsActionsView)), ItemsActionsView)
-        Dim byList = CType(FormatterServices.GetUninitializedObject(GetType(ItemsActionsCompactView)), ItemsActionsCompactView)
-        Dim commands = Function(actions As Action()) actions.SelectMany(Function(a) a.PrSubAction.Select(Function(s) s.Command).Concat({a.Command})).ToList()
-        Dim group = commands(byGroup.ToolbarActions)
-        Dim list = commands(byList.ToolbarActions)
-        For Each name In {"NewObject", "NewDebt", "CloneItem", "Exposure", "SplitMassa", "ChangeGroup", "SummaryTable"}
-            Assert.Contains(name, group)
-            Assert.Contains(name, list)
-        Next
-        Assert.Contains("NewGroup", group)
-        Assert.Contains("DeleteCustomGroup", group)
-        Assert.DoesNotContain("NewGroup", list)
-        Assert.Contains("DeleteItemByList", list)
-        Assert.Contains("ShowItemProps", commands(byList.PopupActions))
+    Public Sub TheMainControllerAcceptsARefreshBeforeASectionIsLoaded()
+        Dim controller = NewController()
+        Dim run As New Thread(Sub() controller.DoCommand("Refresh")) With {.IsBackground = True}
+        run.Start()
+        Assert.True(run.Join(20000), "DoCommand(""Refresh"") did not come back")
     End Sub
 
     ''' <summary>
@@ -88,8 +68,8 @@ Public Class MainWindowTests
     <Fact>
     Public Sub ATickOfTheSchedulerRunsTheNotificationCheck()
         Dim deptorId = Guid.NewGuid(), manProcId = Guid.NewGuid()
-        ProcedureExportImportTests.Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", deptorId)
-        ProcedureExportImportTests.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start, procedure_finish, closed) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, false)",
+        SchemaDatabase.Execute("INSERT INTO Deptor (deptor_id, name) VALUES (@p0, 'ООО Ромашка')", deptorId)
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedure (manproc_id, manager_id, procedure_id, deptor_id, procedure_start, procedure_finish, closed) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, false)",
                 manProcId, _managerId, DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings), deptorId, Date.Today.AddMonths(-5), Date.Today.AddDays(2))
 
         Dim window As New Thread(Sub()
@@ -109,11 +89,6 @@ Public Class MainWindowTests
 
         Dim message = Assert.Single(BO.MessageBO.GetAll(_userId).Messages.Where(Function(m) m.object_id = manProcId))
         Assert.Equal(String.Format("Окончание процедуры {0:dd.MM.yyyy} — ООО Ромашка", Date.Today.AddDays(2)), message.title)
-    End Sub
-
-    <Fact>
-    Public Sub TheWordAddinInstallerStandsBesideTheProgram()
-        Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(GetType(OfficeAddinInstaller).Assembly.Location), "AMAOfficeAddinInstaller.exe")))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

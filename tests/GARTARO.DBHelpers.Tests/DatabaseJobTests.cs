@@ -8,17 +8,14 @@ using GARTARO.NameDeclension.Data;
 using OBVEVO.Domain.Declension;
 using Xunit;
 
-public class DatabaseJobTests : IClassFixture<TestDatabase>
+public class DatabaseJobTests : IClassFixture<SchemaDatabase>
 {
-    readonly TestDatabase _db;
+    readonly SchemaDatabase _db;
 
-    public DatabaseJobTests(TestDatabase db)
+    public DatabaseJobTests(SchemaDatabase db)
     {
         _db = db;
-        // The tables these jobs write, as their SQL names them.
-        _db.Exec("CREATE TABLE IF NOT EXISTS Logs (logs_id uuid PRIMARY KEY, date_change timestamp, act_event text, author uuid, manproc_id uuid, " +
-                 "description text, name_section text, id_record uuid, name_table text, file_path text)");
-        _db.Exec("CREATE TABLE IF NOT EXISTS NameDeclension (declension_id uuid PRIMARY KEY, json text)");
+        _db.WriteSettings();
     }
 
     [Fact]
