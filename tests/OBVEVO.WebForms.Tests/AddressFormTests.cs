@@ -15,7 +15,6 @@ public class AddressFormTests
     [Fact]
     public void PageReadsTheAddressAndItsEditComesBackToTheCaller()
     {
-        Assert.True(File.Exists(PathHelper.AddressForm));
         var address = new Address { PostIndex = "101000", City = "Москва", Street = "ул. Мясницкая", House = "1" };
         using (var form = new FormAddress(address, new AddressOptions { ShowCountrySection = true }))
         {

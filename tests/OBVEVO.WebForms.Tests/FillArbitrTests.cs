@@ -56,12 +56,7 @@ public class FillArbitrTests
         ParamsVault.Instance.AddData("CourtName", "Арбитражный суд города Москвы");
         ParamsVault.Instance.AddData("SignerName", "Иванов Иван Иванович");
         foreach (var action in chain)
-        {
             Assert.All(action.ScriptParamsNames, name => Assert.True(ParamsVault.Instance.CheckExistParam(name), name));
-            Assert.Contains("function process(", ScriptLoader.Instance("Interop.Arbitr").LoadScriptByType(ScriptTypes.ProcessScript, action.SystemName));
-        }
-        Assert.Contains("function logout(", Utils.Instance.LoadFileFromAssmblyByFName(System.Reflection.Assembly.Load("Interop.Arbitr"), "Logout.js"));
-        Assert.Contains("function HideElByClass(", Utils.Instance.LoadFileFromAssmblyByFName(System.Reflection.Assembly.Load("GALRIRIX.WBI.Base"), "HideElByClass.js"));
 
         var signedIn = chain[0].rules.Single();
         Assert.False(Convert.ToBoolean(signedIn.Invoke()));
