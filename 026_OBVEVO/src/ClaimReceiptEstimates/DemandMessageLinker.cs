@@ -179,7 +179,7 @@ namespace ClaimReceiptEstimates
             Dictionary<int, CreditorsDemandRegistered_Queues> map = new Dictionary<int, CreditorsDemandRegistered_Queues>();
             // Очереди с включёнными требованиями (Иск + Об_Завед)
             map.Add(1, CreditorsDemandRegistered_Queues.FirstQueue); // Входящий иск
-            // Several registry queues share one notice code. Queues 41–44 all map to Part.
+            // Several registry queues share one notice code. Queues 41–44 all map to OutOfQueues.
             map.Add(2, CreditorsDemandRegistered_Queues.SecondQueue); // Об_Зарегистрировано
             map.Add(3, CreditorsDemandRegistered_Queues.ThirdQueue); // ОтказВход
             // Очереди с частично включёнными требованиями (Иск + Об_Завед)
