@@ -176,7 +176,6 @@ namespace OBVEVO.Reports.CS.ReportLib
             if (!String.IsNullOrEmpty(cell.TextItem) )
             {
                 writer.Write(cell.TextItem);
-                // A cell made with addSpace keeps a space after its text.
                 if (cell.AddSpace) writer.Write(@"&nbsp;");
             }
             else

@@ -35,8 +35,7 @@ namespace OBVEVO.Reports.CS.ReportLib
                 {
                     if (_excelApp == null)
                     {
-                        // Excel is created through its ProgID, and the instance is cached so that
-                        // every later call reuses the same process.
+                        // The instance is cached so that every later call reuses the same process.
                         _excelApp = (Excel.Application)Microsoft.VisualBasic.Interaction.CreateObject("Excel.Application");
                     }
 

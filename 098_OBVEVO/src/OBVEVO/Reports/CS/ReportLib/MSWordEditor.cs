@@ -149,7 +149,6 @@ namespace OBVEVO.Reports.CS.ReportLib
                 ref MISSING, ref MISSING, ref MISSING, ref MISSING, ref MISSING);
             if (onsave != null)
             {
-                // Word's application events are reached through its event interface.
                 ((Wrd.ApplicationEvents2_Event)_wordApp).DocumentBeforeSave += onsave;
             }
             _wordDoc.ActiveWindow.View.Type = Wrd.WdViewType.wdPrintView;

@@ -88,7 +88,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
                         }
                         commandBarButton.OnAction = PluginConfig.TheInstance.OnAction;
                         commandBarButton.BeginGroup = action.BeginGroup;
-                        //обработчик контроллера подписывается на нажатие кнопки через интерфейс событий кнопки
+                        //обработчик контроллера подписывается на нажатие кнопки
                         ((_CommandBarButtonEvents_Event)commandBarButton).Click += m_Controller.Click;
                         //кнопка добавляется в таблицу кнопок, если её там ещё нет
                         if (!buttons.ContainsKey(action.Command))

@@ -27,7 +27,6 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
 
             try
             {
-                // Starts a new hidden Word through the Word.Application ProgID.
                 application = (Word.Application)Microsoft.VisualBasic.Interaction.CreateObject("Word.Application");
                 application.Visible = false;
 
