@@ -1,8 +1,6 @@
-' The core of BaseGenerator that the first commit lacks, written from its callers (the generators,
-' the element containers, GenerationBO and the programs that drive them): the document's identity
-' and template, the data it reads once, the progress and ParameterNotFound events, the overridable
-' parameter hooks and the output of an HTML template (the parameters as XML through the template's
-' XSLT).
+' The core of BaseGenerator: the document's identity and template, the data it reads once, the
+' progress and ParameterNotFound events, the overridable parameter hooks and the output of an HTML
+' template (the parameters as XML through the template's XSLT).
 Imports System.IO
 Imports System.Xml
 Imports System.Xml.Xsl
@@ -98,8 +96,7 @@ Partial Public MustInherit Class BaseGenerator
     ''' an XSLT file of the program, whose output goes to a new temporary folder (the folder of
     ''' isView documents is the fixed "view" folder). A missing template file is reported and ends
     ''' the construction with FileNotFoundGenerationException. The meeting a document is about is
-    ''' looked up by the ids the procedure row holds (assemblyByProcedureIds); no other lookup is
-    ''' written.
+    ''' looked up by the ids the procedure row holds (assemblyByProcedureIds).
     ''' </summary>
     Public Sub New(ByVal documentId As Guid, ByVal manProcId As Guid, ByVal managerId As Guid, ByVal deptorId As Guid, ByVal procedureId As Guid,
                    Optional ByVal isView As Boolean = False, Optional ByVal testDateTimeNow As Date = Nothing, Optional ByVal assemblyByProcedureIds As Boolean = False)
@@ -318,9 +315,9 @@ Partial Public MustInherit Class BaseGenerator
     End Function
 
     ''' <summary>
-    ''' The manager's and the debtor's details for a document's header, as the programs build them
-    ''' for their own headers: a citizen debtor's name in the genitive, the manager's address from
-    ''' its parts when the combined one is empty, "-" for a missing phone.
+    ''' The manager's and the debtor's details for a document's header: a citizen debtor's name in
+    ''' the genitive, the manager's address from its parts when the combined one is empty, "-" for a
+    ''' missing phone.
     ''' </summary>
     Public Function GetDataManager(ByVal documentId As Guid) As Data.BO.HeaderBO.GetManagerData
         Dim managerProcedure As ManagerProcedureDS.ManagerProcedureRow = GetFirstManagerProcedureRow()

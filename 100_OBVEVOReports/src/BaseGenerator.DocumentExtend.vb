@@ -3,9 +3,8 @@ Imports OBVEVO.Data.BO
 Partial Public MustInherit Class BaseGenerator
 
     ''' <summary>
-    ''' The output kind of this document's template, read from its extend the way the court header
-    ''' reads it: "system" (the program's XSLT output), "openxml", else "word"; an empty extend
-    ''' gives "".
+    ''' The output kind of this document's template, read from its extend: "system" (the program's
+    ''' XSLT output), "openxml", else "word"; an empty extend gives "".
     ''' </summary>
     Public ReadOnly Property GetDocumentExtend As String
         Get

@@ -1,6 +1,5 @@
-' The generator of the document templates (OBVEVO.Reports' DocumentGenerator, which the first commit
-' lacks), written from its callers: GenerationBO and the programs create it for a template, the
-' element containers read its ids, its mail-out row and its data.
+' The generator of the document templates: GenerationBO and the programs create it for a template,
+' the element containers read its ids, its mail-out row and its data.
 Imports OBVEVO.Data
 Imports OBVEVO.Reports.CS.ReportLib
 
