@@ -29,6 +29,10 @@ public class DocumentScansTests
         public void SendStatisticsAddSNILS() => Statistics.Add("snils");
     }
 
+    /// <summary>The page a window opens: the address it keeps in _formURL.</summary>
+    static string PageOf(object window) =>
+        (string)window.GetType().GetField("_formURL", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(window);
+
     [Fact]
     public void A_scan_saved_from_the_add_dialog_is_copied_into_the_managers_folder_and_listed()
     {
@@ -40,6 +44,7 @@ public class DocumentScansTests
 
         using (var dialog = new AddSimpleDocumentForm(controller, ManagerDocScanController.TYPE_PASSPORT))
         {
+            Assert.True(File.Exists(PageOf(dialog)), PageOf(dialog));
             Assert.NotEqual(IntPtr.Zero, dialog.Handle);
             Assert.Contains("\"type\":\"паспорт\"", dialog.GetDocumentTypes());
 
@@ -68,6 +73,7 @@ public class DocumentScansTests
 
         using (var tab = new UCDocumentScansTab())
         {
+            Assert.True(File.Exists(PageOf(tab)), PageOf(tab));
             tab.Init(new ManagerDocScanController(bridge, Guid.NewGuid()));
             // The page holds each scan as the tab lists it: its path as a file URL.
             tab.DeleteDocument("{\"type\":\"паспорт\",\"name\":\"Копия_паспорта.pdf\",\"path\":" + Newtonsoft.Json.JsonConvert.ToString(new Uri(scan).ToString()) + "}");
