@@ -81,6 +81,8 @@ public class ProcedureRegisterTests : IClassFixture<SchemaDatabase>
     [Fact]
     public void A_new_debtor_is_registered_with_its_director()
     {
+        // The program's start sets the Russian culture, in which the registration writes its dates as text.
+        System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("ru-RU");
         Guid manager = Guid.NewGuid(), user = Guid.NewGuid();
         var bankruptcy = new Guid("00000005-0000-0000-0000-000000000000");
         _db.Insert("Manager", ("manager_id", manager), ("lastname", "Иванов"), ("firstname", "Пётр"), ("middlename", "Сергеевич"), ("inn", "770000000001"),
@@ -103,14 +105,14 @@ public class ProcedureRegisterTests : IClassFixture<SchemaDatabase>
         {
             new ProcedureRegisterBO(conn, info.ManagerId).RegisterNewProcedure(info, user, false);
 
-            using (var cmd = new NpgsqlCommand("SELECT d.manager_lastname, d.manager_firstname, d.manager_middlename, d.manager_type " +
+            using (var cmd = new NpgsqlCommand("SELECT d.manager_lastname, d.manager_firstname, d.manager_middlename, d.manager_type, mp.procedure_start " +
                 "FROM Deptor d JOIN ManagerProcedure mp ON mp.deptor_id = d.deptor_id WHERE mp.manproc_id = @id", conn))
             {
                 cmd.Parameters.AddWithValue("id", info.ManProcId);
                 using (var r = cmd.ExecuteReader())
                 {
                     Assert.True(r.Read());
-                    Assert.Equal(new object[] { "Сидоров", "Пётр", "Ильич", 1 }, new[] { r[0], r[1], r[2], r[3] });
+                    Assert.Equal(new object[] { "Сидоров", "Пётр", "Ильич", 1, new DateTime(2024, 1, 15) }, new[] { r[0], r[1], r[2], r[3], r[4] });
                 }
             }
         }

@@ -12,6 +12,8 @@ CREATE TABLE SystemTable (
     Value text
 );
 INSERT INTO SystemTable (Key, Value) VALUES ('VERSION', '6.200.1');
+-- The program writes dates as text in its Russian culture, day first: every connection to the database reads them so.
+DO $$ BEGIN EXECUTE format('ALTER DATABASE %I SET datestyle = ''ISO, DMY''', current_database()); END $$;
 
 -- ===== Reference: procedure types (DBCommon.ManagerProcedureType) ====================
 -- System rows have no parent; a user-defined procedure (custom) points at its system type.
