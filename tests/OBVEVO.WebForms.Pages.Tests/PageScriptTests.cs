@@ -5,6 +5,7 @@ using System.Runtime.Serialization;
 using System.Windows.Forms;
 using OBVEVO.Data;
 using OBVEVO.Domain.Debtor;
+using OBVEVO.Domain.FA.PhysBanruptcyDoc;
 using OBVEVO.Domain.Procedures;
 using OBVEVO.UIBase;
 using OBVEVO.WebForms.Helpers;
@@ -20,6 +21,7 @@ using MoveProcedureForm = CreditorClaims.MoveProcedureForm;
 using ManProcMoveProcedure = OBVEVO.ManagerProcedureSerialization.ManProcMoveProcedure;
 using ProcedureCreateForm = ManagerProcedureForms.ProcedureCreateForm;
 using RegistrationChoice = ManagerProcedureForms.RegistrationChoice;
+using PersonFinancialAnalysisForm = ManagerProcedureForms.PersonFinancialAnalysisForm;
 
 /// <summary>
 /// The program's pages run with their forms as the forms show them (PageScript): the form, made as the program
@@ -209,6 +211,33 @@ public class PageScriptTests : IDisposable
             Assert.Equal(form.GetFormName() + " " + form.GetVersion(), script.Run("el('version').textContent"));
             script.Press("Закрыть");
             Assert.True(form.IsDisposed);
+        }
+    }
+
+    /// <summary>
+    /// A citizen's financial analysis: the deposit of the procedure and the living wages typed on the page reach the
+    /// report's model (DebtorPersonParamsFAModel), read from the page's model as the form's OK hands it to the report.
+    /// </summary>
+    [Fact]
+    public void The_financial_analysis_report_gets_the_living_wages_and_the_deposit()
+    {
+        Guid debtorId = Guid.NewGuid(), manProcId = Guid.NewGuid(), type = new Guid("0000000a-0000-0000-0000-000000000000");
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "Иванов Иван Иванович"), ("json", "{}"), ("is_pensioner", false),
+            ("is_employable", true), ("use_fact_region_for_living_wage", false));
+        _db.Insert("ManagerProcedure", ("manproc_id", manProcId), ("manager_id", _managerId), ("deptor_id", debtorId), ("procedure_id", type),
+            ("info_about_deposit", "{\"наДепозитПеречислено\": 25000}"));
+        Select(debtorId, type);
+        using (var form = new PersonFinancialAnalysisForm(debtorId, manProcId, type))
+        using (var page = new PageScript(Page(PathHelper.FaPersonParamsIndexPath), form))
+        {
+            page.Fill("livingWageForDebtor", "15000,50");
+            page.Fill("livingWageForDependent", "14000");
+
+            var report = JsonConvert.DeserializeObject<DebtorPersonParamsFAModel>(page.Run("GetFAPersonParamsModel()"));
+            Assert.Equal("2", report.WorkerCategory);
+            Assert.Equal("15000.50", report.LivingWageForDebtor);
+            Assert.Equal("14000", report.LivingWageForDependent);
+            Assert.Equal("25000", report.CurrentDepositValue);
         }
     }
 
