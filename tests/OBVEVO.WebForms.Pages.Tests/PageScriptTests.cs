@@ -22,6 +22,7 @@ using ManProcMoveProcedure = OBVEVO.ManagerProcedureSerialization.ManProcMovePro
 using ProcedureCreateForm = ManagerProcedureForms.ProcedureCreateForm;
 using RegistrationChoice = ManagerProcedureForms.RegistrationChoice;
 using PersonFinancialAnalysisForm = ManagerProcedureForms.PersonFinancialAnalysisForm;
+using CreditorsNotificationForm = ManagerProcedureForms.CreditorsNotificationForm;
 
 /// <summary>
 /// The program's pages run with their forms as the forms show them (PageScript): the form, made as the program
@@ -238,6 +239,30 @@ public class PageScriptTests : IDisposable
             Assert.Equal("15000.50", report.LivingWageForDebtor);
             Assert.Equal("14000", report.LivingWageForDependent);
             Assert.Equal("25000", report.CurrentDepositValue);
+        }
+    }
+
+    /// <summary>
+    /// The notices' folder: the form's folder dialog answers later through window.externalObj.success with the id it
+    /// returned at once; the chosen folder, not the id, stands in the folder field.
+    /// </summary>
+    [Fact]
+    public void The_folder_chosen_for_the_creditors_notices_lands_in_the_folder_field()
+    {
+        Guid debtorId = Guid.NewGuid(), manProcId = Guid.NewGuid(), type = new Guid("00000006-0000-0000-0000-000000000000");
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "ООО Должник"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manProcId), ("manager_id", _managerId), ("deptor_id", debtorId), ("procedure_id", type),
+            ("manager_email", ""));
+        Select(debtorId, type);
+        using (var form = new CreditorsNotificationForm(manProcId, _managerId, debtorId, type))
+        using (var page = new PageScript(Page(PathHelper.CreditorsNotificationForm), form))
+        {
+            var folder = page.Run("el('folder').value");
+            page.Press("Выбрать папку");
+            Assert.Equal(folder, page.Run("el('folder').value"));
+
+            page.Run("window.externalObj.success(Object.keys(pending)[0], '/home/user/notices')");
+            Assert.Equal("/home/user/notices", page.Run("el('folder').value"));
         }
     }
 
