@@ -18,6 +18,7 @@ function loadMeetings() {
         meeting = parse(ext.GetAssemblyJsonByIdAndSetAssemblyCacheInAMA(String(m.assembly_id))) || m;
         fields('meeting', meeting);
         el('inReport').checked = !!ext.GetShowInManagerReportValue(meetingId());
+        say(ext.GetLinkEfrsbMessageText() + ' ' + ext.GetLinkEfrsbMessageResultText());
     });
 }
 
@@ -97,7 +98,6 @@ function assemblyStart() {
     button('efrsb', 'Сообщение о собрании', function () { say(ext.ElrolorSendAboutAssembly(JSON.stringify(meeting || {}))); });
     button('efrsb', 'Сообщение о результатах', function () { say(ext.ElrolorSendAboutResults(JSON.stringify(meeting || {}))); });
     button('efrsb', 'Коммерсантъ', function () { ext.OpenRequestContractKommersant(); });
-    say(ext.GetLinkEfrsbMessageText() + ' ' + ext.GetLinkEfrsbMessageResultText());
     if (!ext.GetIsLocalDB() && ext.CheckDatamartConnection()) {
         button('efrsb', 'На сайт', function () { say(ext.CreateNewAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
         button('efrsb', 'Убрать с сайта', function () { say(ext.DeleteAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
