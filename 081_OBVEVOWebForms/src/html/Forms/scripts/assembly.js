@@ -37,11 +37,13 @@ function addresses(target, day, edit) {
 
 function assemblyStart() {
     document.body.innerHTML = '<div id="phone"></div><div id="meetings"></div><h4>Собрание</h4><div id="meeting"></div>' +
-        '<div id="address"></div><label><input type="checkbox" id="inReport"> в отчёт управляющего</label><div id="meetingButtons"></div>' +
+        '<div id="address"></div><label><input type="checkbox" id="inReport"> в отчёт управляющего</label><div id="reception"></div><div id="meetingButtons"></div>' +
         '<h4>Участники</h4><div id="members"></div><h4>Документы</h4><label><input type="checkbox" id="package"> пакетом</label> ' +
         '<label>Папка <input id="folder"></label><div id="documents"></div><h4>ЕФРСБ и сайт</h4><div id="efrsb"></div><pre id="answer"></pre>';
     el('phone').appendChild(document.createTextNode(ext.GetDebtorName() + ', ' + ext.GetDebtorAddress() + '; ' + ext.GetManagerWorkAddress() + ', ' + ext.GetManagerPhone()));
     loadMeetings();
+    // The manager's reception hours (IntervalTime: начало, конец), edited here and saved as his defaults.
+    var reception = fields('reception', parse(ext.GetDefaultReceptionTimeJson()) || {});
     el('inReport').onclick = function () { ext.SaveShowInManagerReportValue(el('inReport').checked, meetingId()); };
     var fresh = null;
     button('meetingButtons', 'Новое собрание', function () {
@@ -61,10 +63,7 @@ function assemblyStart() {
     button('meetingButtons', 'Адрес собрания', function () { if (meeting) { addresses(meeting, meetingDate(), true); } });
     button('meetingButtons', 'Повестка', function () { say(ext.GetProceduresAgenda() + '\n' + ext.GetProcedureAgendaFull()); });
     button('meetingButtons', 'Вопрос в отчёт', function () { ext.SetTrueShowInManagerReportValueIfAddedQuestion(JSON.stringify(meeting || {}), meetingId()); });
-    button('meetingButtons', 'Время приёма', function () {
-        var time = parse(ext.GetDefaultReceptionTimeJson()) || {};
-        ext.SetDefaultReceptionTime(String(time.begin || time.Begin || '10:00'), String(time.end || time.End || '17:00'));
-    });
+    button('meetingButtons', 'Время приёма', function () { ext.SetDefaultReceptionTime(String(reception.начало), String(reception.конец)); });
     button('meetingButtons', 'Выходные дни', function () { var d = new Date(); say(ext.GetHolidaysByDate(d.getFullYear(), d.getMonth() + 1)); });
     actions('members', ['ContactAllLookup', 'ContactOneLookup', 'GetRepresentatives', 'GetSRO', 'GetDebtorHeir', 'GetPhysicFIOAndAddress',
         'GetRosreestr', 'GetTemplatesByGroup', 'GetCountWorker', 'GetJudgeInfo', 'GetProcedureId'], say);
