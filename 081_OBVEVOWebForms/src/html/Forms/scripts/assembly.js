@@ -97,7 +97,8 @@ function assemblyStart() {
     button('efrsb', 'Сообщение о собрании', function () { say(ext.ElrolorSendAboutAssembly(JSON.stringify(meeting || {}))); });
     button('efrsb', 'Сообщение о результатах', function () { say(ext.ElrolorSendAboutResults(JSON.stringify(meeting || {}))); });
     button('efrsb', 'Коммерсантъ', function () { ext.OpenRequestContractKommersant(); });
-    if (!ext.GetIsLocalDB() && ext.CheckDatamartConnection()) {
+    // CheckDatamartConnection answers the text "True" or "False".
+    if (!ext.GetIsLocalDB() && String(ext.CheckDatamartConnection()) === 'True') {
         button('efrsb', 'На сайт', function () { say(ext.CreateNewAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
         button('efrsb', 'Убрать с сайта', function () { say(ext.DeleteAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
         button('efrsb', 'Открыть на сайте', function () { ext.OpenDatamartUrl(ext.GetBaseDatamartUrl() + ext.GetAuthForDatamartUrl()); });
