@@ -1,7 +1,9 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Reflection;
 using System.Runtime.Serialization;
+using System.Threading;
 using System.Windows.Forms;
 using OBVEVO.Data;
 using OBVEVO.Domain.Debtor;
@@ -20,6 +22,7 @@ using MoveProcedureForm = CreditorClaims.MoveProcedureForm;
 using ManProcMoveProcedure = OBVEVO.ManagerProcedureSerialization.ManProcMoveProcedure;
 using ProcedureCreateForm = ManagerProcedureForms.ProcedureCreateForm;
 using RegistrationChoice = ManagerProcedureForms.RegistrationChoice;
+using AssemblyController = ManagerProcedureForms.AssemblyController;
 
 /// <summary>
 /// The program's pages run with their forms as the forms show them (PageScript): the form, made as the program
@@ -210,6 +213,57 @@ public class PageScriptTests : IDisposable
             script.Press("Закрыть");
             Assert.True(form.IsDisposed);
         }
+    }
+
+    /// <summary>
+    /// The creditors' meetings page with the view the section opens (132 AssemblyContentView over the AssemblyController,
+    /// made without its constructor, whose registration with the window manager loads WPF) after the program's start
+    /// (Program.Configure, the Russian culture): the manager's reception hours open in the page's fields and «Время приёма» saves them as
+    /// typed; a data mart the manager cannot reach ("False") offers none of its buttons. (The view's
+    /// CheckDatamartConnection reads the current licence first, which no test holds: here it answers as it does when
+    /// the authorisation fails.)
+    /// </summary>
+    [Fact]
+    public void The_meeting_page_saves_the_managers_reception_hours_and_offers_no_data_mart_it_cannot_reach()
+    {
+        Guid debtorId = Guid.NewGuid(), type = new Guid("00000006-0000-0000-0000-000000000000");
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "ООО Должник"));
+        _db.Insert("ManagerProcedure", ("manproc_id", Guid.NewGuid()), ("manager_id", _managerId), ("deptor_id", debtorId), ("procedure_id", type));
+        Scalar($"UPDATE Manager SET reception_time_begin = '2024-01-01 11:30', reception_time_end = '2024-01-01 19:00', default_post_address = 0, phone = '' WHERE manager_id = '{_managerId}'");
+        Select(debtorId, type);
+        var state = (WorkspaceState)AMABaseController.Instance.View.State;
+        state.CurrentSection = "AssemblyCreditorSection";
+        var controller = (AssemblyController)FormatterServices.GetUninitializedObject(typeof(AssemblyController));
+        typeof(AMABaseController).GetField("pView", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(controller, AMABaseController.Instance.View);
+        AssemblyController.AssemblyControllerInstance = controller;
+        typeof(WorkspaceState).Assembly.GetType("ManagerProcedureForms.Program").GetMethod("Configure", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, null);
+        var culture = Thread.CurrentThread.CurrentCulture;
+        Thread.CurrentThread.CurrentCulture = new CultureInfo("ru-RU");
+        try
+        {
+            using (var view = new MeetingViewWithoutDatamart())
+            {
+                state.ContentView = view;
+                using (var page = new PageScript(Page(PathHelper.AssemblyIndex), view))
+                {
+                    Assert.Equal("11:30", page.Run("el('reception').getElementsByTagName('input')[0].value"));
+                    page.Fill("конец", "18:30");
+                    page.Press("Время приёма");
+
+                    Assert.Equal("11:30-18:30", Scalar($"SELECT to_char(reception_time_begin, 'HH24:MI-') || to_char(reception_time_end, 'HH24:MI') FROM Manager WHERE manager_id = '{_managerId}'"));
+                    Assert.DoesNotContain("На сайт", page.Run("el('efrsb').textContent"));
+                }
+            }
+        }
+        finally
+        {
+            Thread.CurrentThread.CurrentCulture = culture;
+        }
+    }
+
+    class MeetingViewWithoutDatamart : Assembly.Views.AssemblyContentView
+    {
+        public new string CheckDatamartConnection() => "False";
     }
 
     public void Dispose()
