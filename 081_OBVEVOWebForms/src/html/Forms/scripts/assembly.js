@@ -101,7 +101,8 @@ function assemblyStart() {
     if (!ext.GetIsLocalDB() && String(ext.CheckDatamartConnection()) === 'True') {
         button('efrsb', 'На сайт', function () { say(ext.CreateNewAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
         button('efrsb', 'Убрать с сайта', function () { say(ext.DeleteAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
-        button('efrsb', 'Открыть на сайте', function () { ext.OpenDatamartUrl(ext.GetBaseDatamartUrl() + ext.GetAuthForDatamartUrl()); });
+        // The committee's page (GetAuthForDatamartUrl's datamart_url): OpenDatamartUrl adds the site before it and the auth after it.
+        button('efrsb', 'Открыть на сайте', function () { ext.OpenDatamartUrl('/committee.php?'); });
     }
     if (!ext.GetSupportIsActive()) {
         button('efrsb', 'Поддержка', function () { ext.MailToSupport(); });
