@@ -87,7 +87,11 @@ function assemblyStart() {
     button('documents', 'Бюллетени', function () { ext.GenerateBulletinPackage(JSON.stringify(participants()), true); });
     button('documents', 'Лист голосования', function () { ext.GenerateVoteList(); });
     button('documents', 'Конверты', function () { ext.PrintEnvelope(JSON.stringify(participants())); });
-    button('documents', 'Документ по шаблону', function () { ext.GenerateTemplateById(prompt('Шаблон', '') || '', ext.GetActionId(meetingId())); });
+    // The template's document id (GetTemplatesByGroup's documentId) and the procedure's action of that document.
+    button('documents', 'Документ по шаблону', function () {
+        var template = prompt('Шаблон', '');
+        if (template) { ext.GenerateTemplateById(template, ext.GetActionId(template)); }
+    });
     button('documents', 'Подпись', function () { say(ext.ShowDigitalSignatureDialog(el('folder').value)); });
     button('documents', 'Выбрать папку', function () { el('folder').value = ext.OpenFolderDialog(el('folder').value) || el('folder').value; });
     button('documents', 'Открыть папку', function () { ext.OpenFolder(el('folder').value); });
