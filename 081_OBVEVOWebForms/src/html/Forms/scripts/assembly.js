@@ -103,8 +103,17 @@ function assemblyStart() {
     button('efrsb', 'Коммерсантъ', function () { ext.OpenRequestContractKommersant(); });
     // CheckDatamartConnection answers the text "True" or "False".
     if (!ext.GetIsLocalDB() && String(ext.CheckDatamartConnection()) === 'True') {
-        button('efrsb', 'На сайт', function () { say(ext.CreateNewAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
-        button('efrsb', 'Убрать с сайта', function () { say(ext.DeleteAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
+        // The site's id of the meeting is kept in it (idСобранияНаВитрине); the removal takes that id alone.
+        button('efrsb', 'На сайт', function () {
+            var answer = parse(ext.CreateNewAssemblyOnDatamart(JSON.stringify(meeting || {}))) || {};
+            if (answer.ok && meeting) { meeting.idСобранияНаВитрине = answer.id_Meeting; ext.SaveToAMA(JSON.stringify(meeting)); }
+            say(answer);
+        });
+        button('efrsb', 'Убрать с сайта', function () {
+            var answer = parse(ext.DeleteAssemblyOnDatamart(JSON.stringify(meeting && meeting.idСобранияНаВитрине || ''))) || {};
+            if (answer.id_Meeting_can_be_forgotten && meeting) { delete meeting.idСобранияНаВитрине; ext.SaveToAMA(JSON.stringify(meeting)); }
+            say(answer);
+        });
         // The committee's page (GetAuthForDatamartUrl's datamart_url): OpenDatamartUrl adds the site before it and the auth after it.
         button('efrsb', 'Открыть на сайте', function () { ext.OpenDatamartUrl('/committee.php?'); });
     }
