@@ -62,7 +62,13 @@ function assemblyStart() {
     button('meetingButtons', 'Инициатор', function () { say(ext.GetCreditorInitiatorFromLookup()); });
     button('meetingButtons', 'Адрес собрания', function () { if (meeting) { addresses(meeting, meetingDate(), true); } });
     button('meetingButtons', 'Повестка', function () { say(ext.GetProceduresAgenda() + '\n' + ext.GetProcedureAgendaFull()); });
-    button('meetingButtons', 'Вопрос в отчёт', function () { ext.SetTrueShowInManagerReportValueIfAddedQuestion(JSON.stringify(meeting || {}), meetingId()); });
+    // The titles of the meeting's main questions, which the view matches against the report's questions.
+    button('meetingButtons', 'Вопрос в отчёт', function () {
+        var titles = [], questions = meeting && meeting.вопросы && meeting.вопросы.основныеВопросы || [];
+        for (var i = 0; i < questions.length; i++) { titles.push(questions[i].названиеВопроса); }
+        ext.SetTrueShowInManagerReportValueIfAddedQuestion(JSON.stringify(titles), meetingId());
+        el('inReport').checked = !!ext.GetShowInManagerReportValue(meetingId());
+    });
     button('meetingButtons', 'Время приёма', function () { ext.SetDefaultReceptionTime(String(reception.начало), String(reception.конец)); });
     button('meetingButtons', 'Выходные дни', function () { var d = new Date(); say(ext.GetHolidaysByDate(d.getFullYear(), d.getMonth() + 1)); });
     actions('members', ['ContactAllLookup', 'ContactOneLookup', 'GetRepresentatives', 'GetSRO', 'GetDebtorHeir', 'GetPhysicFIOAndAddress',
