@@ -104,8 +104,10 @@ function assemblyStart() {
     el('package').checked = !!ext.GetDocumentsGenerationType();
     el('package').onclick = function () { ext.SetDocumentsGenerationType(el('package').checked); };
     el('folder').value = ext.GetFoldersForNotificationDocs() || '';
-    button('efrsb', 'Сообщение о собрании', function () { say(ext.ElrolorSendAboutAssembly(JSON.stringify(meeting || {}))); });
-    button('efrsb', 'Сообщение о результатах', function () { say(ext.ElrolorSendAboutResults(JSON.stringify(meeting || {}))); });
+    // The view saves the meeting with the message's number and date and hands it back: the page goes on with that meeting.
+    function sent(answer) { if (answer) { meeting = parse(answer); fields('meeting', meeting); say(answer); } }
+    button('efrsb', 'Сообщение о собрании', function () { sent(ext.ElrolorSendAboutAssembly(JSON.stringify(meeting || {}))); });
+    button('efrsb', 'Сообщение о результатах', function () { sent(ext.ElrolorSendAboutResults(JSON.stringify(meeting || {}))); });
     button('efrsb', 'Коммерсантъ', function () { ext.OpenRequestContractKommersant(); });
     // CheckDatamartConnection answers the text "True" or "False".
     if (!ext.GetIsLocalDB() && String(ext.CheckDatamartConnection()) === 'True') {
