@@ -129,7 +129,8 @@ function assemblyStart() {
         button('efrsb', 'Поддержка', function () { ext.MailToSupport(); });
         button('efrsb', 'Активировать поддержку', function () { ext.ShowActivateSupport(); });
     }
-    button('efrsb', 'Справка', function () { ext.OpenSupportLink(meetingId()); });
+    // OpenSupportLink takes a help article's number: the meetings' chapter (InstructionUrlIds.ChapterMeeting).
+    button('efrsb', 'Справка', function () { ext.OpenSupportLink('34'); });
     ext.UpdateIsFirstAssembly();
     ext.OptWarn(JSON.stringify({ page: meetingKind, edition: ext.GetProductEdition(), lite: ext.GetIsLite() }));
 }
