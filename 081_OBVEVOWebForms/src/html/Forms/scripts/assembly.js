@@ -48,7 +48,8 @@ function assemblyStart() {
     var fresh = null;
     button('meetingButtons', 'Новое собрание', function () {
         var day = prompt('Дата и время собрания (ГГГГ/ММ/ДД ЧЧ:ММ)', '');
-        if (day) { fresh = { датаСобрания: day }; addresses(fresh, day, false); }
+        // A new meeting's agenda starts empty (CreateNewAssembly reads its main questions).
+        if (day) { fresh = { датаСобрания: day, вопросы: { основныеВопросы: [], дополнительныеВопросы: [], заявки: [] } }; addresses(fresh, day, false); }
     });
     button('meetingButtons', 'Создать', function () {
         if (!fresh) { return; }
