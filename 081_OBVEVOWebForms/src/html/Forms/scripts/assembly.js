@@ -88,8 +88,8 @@ function assemblyStart() {
     button('documents', 'Уведомления в PDF', function () {
         var folder = el('folder').value;
         if (!ext.ValidatePath(folder)) { ext.AskAndCreateDirectory(folder); }
-        ext.SaveNotificationAsPDF(JSON.stringify(participants()), el('package').checked,
-            JSON.stringify({ путьДоФХ: folder, открытьПапкуПослеСохранения: true, генерироватьПакетно: el('package').checked }));
+        ext.SaveNotificationAsPDF(JSON.stringify(participants()), el('package').checked, JSON.stringify({ путьДоФХ: folder,
+            открытьПапкуПослеСохранения: true, генерироватьПакетно: el('package').checked, сохранитьКакАрхив: !!certificate, сертификат: certificate }));
     });
     button('documents', 'Бюллетени', function () { ext.GenerateBulletinPackage(JSON.stringify(participants()), true); });
     button('documents', 'Лист голосования', function () { ext.GenerateVoteList(); });
@@ -99,7 +99,9 @@ function assemblyStart() {
         var template = prompt('Шаблон', '');
         if (template) { ext.GenerateTemplateById(template, ext.GetActionId(template)); }
     });
-    button('documents', 'Подпись', function () { say(ext.ShowDigitalSignatureDialog(el('folder').value)); });
+    // The signature dialog's answer (a certificate's serial number, or "Без сертификата") makes the PDFs a postal archive signed with it.
+    var certificate = null;
+    button('documents', 'Подпись', function () { certificate = ext.ShowDigitalSignatureDialog(el('folder').value); say(certificate); });
     button('documents', 'Выбрать папку', function () { el('folder').value = ext.OpenFolderDialog(el('folder').value) || el('folder').value; });
     button('documents', 'Открыть папку', function () { ext.OpenFolder(el('folder').value); });
     el('package').checked = !!ext.GetDocumentsGenerationType();
