@@ -40,7 +40,9 @@ function assemblyStart() {
         '<div id="address"></div><label><input type="checkbox" id="inReport"> в отчёт управляющего</label><div id="reception"></div><div id="meetingButtons"></div>' +
         '<h4>Участники</h4><div id="members"></div><h4>Документы</h4><label><input type="checkbox" id="package"> пакетом</label> ' +
         '<label>Папка <input id="folder"></label><div id="documents"></div><h4>ЕФРСБ и сайт</h4><div id="efrsb"></div><pre id="answer"></pre>';
-    el('phone').appendChild(document.createTextNode(ext.GetDebtorName() + ', ' + ext.GetDebtorAddress() + '; ' + ext.GetManagerWorkAddress() + ', ' + ext.GetManagerPhone()));
+    // The debtor's name (its cases as JSON) and the addresses (MemberAddress JSON).
+    var name = parse(ext.GetDebtorName()) || {}, address = parse(ext.GetDebtorAddress()) || {}, work = parse(ext.GetManagerWorkAddress()) || {};
+    el('phone').appendChild(document.createTextNode(name.именительный + ', ' + address.полныйАдрес + '; ' + work.полныйАдрес + ', ' + ext.GetManagerPhone()));
     loadMeetings();
     // The manager's reception hours (IntervalTime: начало, конец), edited here and saved as his defaults.
     var reception = fields('reception', parse(ext.GetDefaultReceptionTimeJson()) || {});
