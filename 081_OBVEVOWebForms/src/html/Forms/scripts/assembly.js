@@ -62,7 +62,12 @@ function assemblyStart() {
     });
     button('meetingButtons', 'Сохранить', function () { if (meeting) { ext.SaveToAMA(JSON.stringify(meeting)); ext.OnSaveAndGoToAgenda(false); } });
     button('meetingButtons', 'Удалить', function () { if (meeting) { ext.DeleteAssembly(); meeting = null; fields('meeting', {}); loadMeetings(); } });
-    button('meetingButtons', 'Инициатор', function () { say(ext.GetCreditorInitiatorFromLookup()); });
+    // The creditors chosen as initiators go into the new meeting, or else the chosen one, and are saved with it (инициаторы).
+    button('meetingButtons', 'Инициатор', function () {
+        var chosen = parse(ext.GetCreditorInitiatorFromLookup()), target = fresh || meeting;
+        if (chosen && target) { target.инициаторы = chosen; if (target === meeting) { fields('meeting', meeting); } }
+        say(chosen);
+    });
     button('meetingButtons', 'Адрес собрания', function () { if (meeting) { addresses(meeting, meetingDate(), true); } });
     button('meetingButtons', 'Повестка', function () { say(ext.GetProceduresAgenda() + '\n' + ext.GetProcedureAgendaFull()); });
     // The titles of the meeting's main questions, which the view matches against the report's questions.
