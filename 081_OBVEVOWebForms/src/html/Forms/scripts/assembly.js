@@ -83,9 +83,10 @@ function assemblyStart() {
         'GetRosreestr', 'GetTemplatesByGroup', 'GetCountWorker', 'GetJudgeInfo', 'GetProcedureId'], say);
     button('members', 'Участники', function () { say(participants()); });
     button('members', 'Комитет кредиторов', function () { say(ext.GetCommCreditors(JSON.stringify(meeting || {}))); });
+    // A representative of the creditor chosen in the contacts (CreateNewRepresentative needs its creditorContactId).
     button('members', 'Представитель', function () {
-        var name = prompt('ФИО представителя', '');
-        if (name) { say(ext.CreateNewRepresentative(JSON.stringify({ fullName: name }))); }
+        var creditor = parse(ext.ContactOneLookup()), name = creditor && prompt('ФИО представителя', '');
+        if (name) { say(ext.CreateNewRepresentative(JSON.stringify({ creditorContactId: creditor.id, fullName: name }))); }
     });
     button('members', 'Изменить контакт', function () { say(ext.EditContact(prompt('Участник (JSON)', '{}') || '{}')); });
     button('members', 'Работники', function () { ext.OpenWorkerProps(); });
