@@ -18,6 +18,7 @@ function loadMeetings() {
         meeting = parse(ext.GetAssemblyJsonByIdAndSetAssemblyCacheInAMA(String(m.assembly_id))) || m;
         fields('meeting', meeting);
         el('inReport').checked = !!ext.GetShowInManagerReportValue(meetingId());
+        say(ext.GetLinkEfrsbMessageText() + ' ' + ext.GetLinkEfrsbMessageResultText());
     });
 }
 
@@ -36,16 +37,21 @@ function addresses(target, day, edit) {
 
 function assemblyStart() {
     document.body.innerHTML = '<div id="phone"></div><div id="meetings"></div><h4>Собрание</h4><div id="meeting"></div>' +
-        '<div id="address"></div><label><input type="checkbox" id="inReport"> в отчёт управляющего</label><div id="meetingButtons"></div>' +
+        '<div id="address"></div><label><input type="checkbox" id="inReport"> в отчёт управляющего</label><div id="reception"></div><div id="meetingButtons"></div>' +
         '<h4>Участники</h4><div id="members"></div><h4>Документы</h4><label><input type="checkbox" id="package"> пакетом</label> ' +
         '<label>Папка <input id="folder"></label><div id="documents"></div><h4>ЕФРСБ и сайт</h4><div id="efrsb"></div><pre id="answer"></pre>';
-    el('phone').appendChild(document.createTextNode(ext.GetDebtorName() + ', ' + ext.GetDebtorAddress() + '; ' + ext.GetManagerWorkAddress() + ', ' + ext.GetManagerPhone()));
+    // The debtor's name (its cases as JSON) and the addresses (MemberAddress JSON).
+    var name = parse(ext.GetDebtorName()) || {}, address = parse(ext.GetDebtorAddress()) || {}, work = parse(ext.GetManagerWorkAddress()) || {};
+    el('phone').appendChild(document.createTextNode(name.именительный + ', ' + address.полныйАдрес + '; ' + work.полныйАдрес + ', ' + ext.GetManagerPhone()));
     loadMeetings();
+    // The manager's reception hours (IntervalTime: начало, конец), edited here and saved as his defaults.
+    var reception = fields('reception', parse(ext.GetDefaultReceptionTimeJson()) || {});
     el('inReport').onclick = function () { ext.SaveShowInManagerReportValue(el('inReport').checked, meetingId()); };
     var fresh = null;
     button('meetingButtons', 'Новое собрание', function () {
         var day = prompt('Дата и время собрания (ГГГГ/ММ/ДД ЧЧ:ММ)', '');
-        if (day) { fresh = { датаСобрания: day }; addresses(fresh, day, false); }
+        // A new meeting's agenda starts empty (CreateNewAssembly reads its main questions).
+        if (day) { fresh = { датаСобрания: day, вопросы: { основныеВопросы: [], дополнительныеВопросы: [], заявки: [] } }; addresses(fresh, day, false); }
     });
     button('meetingButtons', 'Создать', function () {
         if (!fresh) { return; }
@@ -56,22 +62,31 @@ function assemblyStart() {
     });
     button('meetingButtons', 'Сохранить', function () { if (meeting) { ext.SaveToAMA(JSON.stringify(meeting)); ext.OnSaveAndGoToAgenda(false); } });
     button('meetingButtons', 'Удалить', function () { if (meeting) { ext.DeleteAssembly(); meeting = null; fields('meeting', {}); loadMeetings(); } });
-    button('meetingButtons', 'Инициатор', function () { say(ext.GetCreditorInitiatorFromLookup()); });
+    // The creditors chosen as initiators go into the new meeting, or else the chosen one, and are saved with it (инициаторы).
+    button('meetingButtons', 'Инициатор', function () {
+        var chosen = parse(ext.GetCreditorInitiatorFromLookup()), target = fresh || meeting;
+        if (chosen && target) { target.инициаторы = chosen; if (target === meeting) { fields('meeting', meeting); } }
+        say(chosen);
+    });
     button('meetingButtons', 'Адрес собрания', function () { if (meeting) { addresses(meeting, meetingDate(), true); } });
     button('meetingButtons', 'Повестка', function () { say(ext.GetProceduresAgenda() + '\n' + ext.GetProcedureAgendaFull()); });
-    button('meetingButtons', 'Вопрос в отчёт', function () { ext.SetTrueShowInManagerReportValueIfAddedQuestion(JSON.stringify(meeting || {}), meetingId()); });
-    button('meetingButtons', 'Время приёма', function () {
-        var time = parse(ext.GetDefaultReceptionTimeJson()) || {};
-        ext.SetDefaultReceptionTime(String(time.begin || time.Begin || '10:00'), String(time.end || time.End || '17:00'));
+    // The titles of the meeting's main questions, which the view matches against the report's questions.
+    button('meetingButtons', 'Вопрос в отчёт', function () {
+        var titles = [], questions = meeting && meeting.вопросы && meeting.вопросы.основныеВопросы || [];
+        for (var i = 0; i < questions.length; i++) { titles.push(questions[i].названиеВопроса); }
+        ext.SetTrueShowInManagerReportValueIfAddedQuestion(JSON.stringify(titles), meetingId());
+        el('inReport').checked = !!ext.GetShowInManagerReportValue(meetingId());
     });
+    button('meetingButtons', 'Время приёма', function () { ext.SetDefaultReceptionTime(String(reception.начало), String(reception.конец)); });
     button('meetingButtons', 'Выходные дни', function () { var d = new Date(); say(ext.GetHolidaysByDate(d.getFullYear(), d.getMonth() + 1)); });
     actions('members', ['ContactAllLookup', 'ContactOneLookup', 'GetRepresentatives', 'GetSRO', 'GetDebtorHeir', 'GetPhysicFIOAndAddress',
         'GetRosreestr', 'GetTemplatesByGroup', 'GetCountWorker', 'GetJudgeInfo', 'GetProcedureId'], say);
     button('members', 'Участники', function () { say(participants()); });
     button('members', 'Комитет кредиторов', function () { say(ext.GetCommCreditors(JSON.stringify(meeting || {}))); });
+    // A representative of the creditor chosen in the contacts (CreateNewRepresentative needs its creditorContactId).
     button('members', 'Представитель', function () {
-        var name = prompt('ФИО представителя', '');
-        if (name) { say(ext.CreateNewRepresentative(JSON.stringify({ fullName: name }))); }
+        var creditor = parse(ext.ContactOneLookup()), name = creditor && prompt('ФИО представителя', '');
+        if (name) { say(ext.CreateNewRepresentative(JSON.stringify({ creditorContactId: creditor.id, fullName: name }))); }
     });
     button('members', 'Изменить контакт', function () { say(ext.EditContact(prompt('Участник (JSON)', '{}') || '{}')); });
     button('members', 'Работники', function () { ext.OpenWorkerProps(); });
@@ -81,33 +96,52 @@ function assemblyStart() {
     button('documents', 'Уведомления в PDF', function () {
         var folder = el('folder').value;
         if (!ext.ValidatePath(folder)) { ext.AskAndCreateDirectory(folder); }
-        ext.SaveNotificationAsPDF(JSON.stringify(participants()), el('package').checked,
-            JSON.stringify({ путьДоФХ: folder, открытьПапкуПослеСохранения: true, генерироватьПакетно: el('package').checked }));
+        ext.SaveNotificationAsPDF(JSON.stringify(participants()), el('package').checked, JSON.stringify({ путьДоФХ: folder,
+            открытьПапкуПослеСохранения: true, генерироватьПакетно: el('package').checked, сохранитьКакАрхив: !!certificate, сертификат: certificate }));
     });
     button('documents', 'Бюллетени', function () { ext.GenerateBulletinPackage(JSON.stringify(participants()), true); });
     button('documents', 'Лист голосования', function () { ext.GenerateVoteList(); });
     button('documents', 'Конверты', function () { ext.PrintEnvelope(JSON.stringify(participants())); });
-    button('documents', 'Документ по шаблону', function () { ext.GenerateTemplateById(prompt('Шаблон', '') || '', ext.GetActionId(meetingId())); });
-    button('documents', 'Подпись', function () { say(ext.ShowDigitalSignatureDialog(el('folder').value)); });
+    // The template's document id (GetTemplatesByGroup's documentId) and the procedure's action of that document.
+    button('documents', 'Документ по шаблону', function () {
+        var template = prompt('Шаблон', '');
+        if (template) { ext.GenerateTemplateById(template, ext.GetActionId(template)); }
+    });
+    // The signature dialog's answer (a certificate's serial number, or "Без сертификата") makes the PDFs a postal archive signed with it.
+    var certificate = null;
+    button('documents', 'Подпись', function () { certificate = ext.ShowDigitalSignatureDialog(el('folder').value); say(certificate); });
     button('documents', 'Выбрать папку', function () { el('folder').value = ext.OpenFolderDialog(el('folder').value) || el('folder').value; });
     button('documents', 'Открыть папку', function () { ext.OpenFolder(el('folder').value); });
     el('package').checked = !!ext.GetDocumentsGenerationType();
     el('package').onclick = function () { ext.SetDocumentsGenerationType(el('package').checked); };
     el('folder').value = ext.GetFoldersForNotificationDocs() || '';
-    button('efrsb', 'Сообщение о собрании', function () { say(ext.ElrolorSendAboutAssembly(JSON.stringify(meeting || {}))); });
-    button('efrsb', 'Сообщение о результатах', function () { say(ext.ElrolorSendAboutResults(JSON.stringify(meeting || {}))); });
+    // The view saves the meeting with the message's number and date and hands it back: the page goes on with that meeting.
+    function sent(answer) { if (answer) { meeting = parse(answer); fields('meeting', meeting); say(answer); } }
+    button('efrsb', 'Сообщение о собрании', function () { sent(ext.ElrolorSendAboutAssembly(JSON.stringify(meeting || {}))); });
+    button('efrsb', 'Сообщение о результатах', function () { sent(ext.ElrolorSendAboutResults(JSON.stringify(meeting || {}))); });
     button('efrsb', 'Коммерсантъ', function () { ext.OpenRequestContractKommersant(); });
-    say(ext.GetLinkEfrsbMessageText() + ' ' + ext.GetLinkEfrsbMessageResultText());
-    if (!ext.GetIsLocalDB() && ext.CheckDatamartConnection()) {
-        button('efrsb', 'На сайт', function () { say(ext.CreateNewAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
-        button('efrsb', 'Убрать с сайта', function () { say(ext.DeleteAssemblyOnDatamart(JSON.stringify(meeting || {}))); });
-        button('efrsb', 'Открыть на сайте', function () { ext.OpenDatamartUrl(ext.GetBaseDatamartUrl() + ext.GetAuthForDatamartUrl()); });
+    // CheckDatamartConnection answers the text "True" or "False".
+    if (!ext.GetIsLocalDB() && String(ext.CheckDatamartConnection()) === 'True') {
+        // The site's id of the meeting is kept in it (idСобранияНаВитрине); the removal takes that id alone.
+        button('efrsb', 'На сайт', function () {
+            var answer = parse(ext.CreateNewAssemblyOnDatamart(JSON.stringify(meeting || {}))) || {};
+            if (answer.ok && meeting) { meeting.idСобранияНаВитрине = answer.id_Meeting; ext.SaveToAMA(JSON.stringify(meeting)); }
+            say(answer);
+        });
+        button('efrsb', 'Убрать с сайта', function () {
+            var answer = parse(ext.DeleteAssemblyOnDatamart(JSON.stringify(meeting && meeting.idСобранияНаВитрине || ''))) || {};
+            if (answer.id_Meeting_can_be_forgotten && meeting) { delete meeting.idСобранияНаВитрине; ext.SaveToAMA(JSON.stringify(meeting)); }
+            say(answer);
+        });
+        // The committee's page (GetAuthForDatamartUrl's datamart_url): OpenDatamartUrl adds the site before it and the auth after it.
+        button('efrsb', 'Открыть на сайте', function () { ext.OpenDatamartUrl('/committee.php?'); });
     }
     if (!ext.GetSupportIsActive()) {
         button('efrsb', 'Поддержка', function () { ext.MailToSupport(); });
         button('efrsb', 'Активировать поддержку', function () { ext.ShowActivateSupport(); });
     }
-    button('efrsb', 'Справка', function () { ext.OpenSupportLink(meetingId()); });
+    // OpenSupportLink takes a help article's number: the meetings' chapter (InstructionUrlIds.ChapterMeeting).
+    button('efrsb', 'Справка', function () { ext.OpenSupportLink('34'); });
     ext.UpdateIsFirstAssembly();
     ext.OptWarn(JSON.stringify({ page: meetingKind, edition: ext.GetProductEdition(), lite: ext.GetIsLite() }));
 }
