@@ -19,6 +19,11 @@ function jss(value) {
     return JSON.stringify(value).replace(/"\/Date\((-?\d+)\)\/"/g, '"\\/Date($1)\\/"');
 }
 
+// A number as text with a decimal comma, as the forms' Convert.ToDouble reads it in the program's Russian culture.
+function decimalText(value) {
+    return String(value).replace('.', ',');
+}
+
 // The debtor as the control-bodies service reads it (GetKO), made from the bridges' debtor data (DebtorFullInfo).
 function regulationDebtor(d) {
     d = d || {};
