@@ -92,11 +92,10 @@ function previewStart() {
     button('buttons', 'Обновить', loadReport);
     button('buttons', 'В Word', function () { say('answer', ext.PrintReport(reportHtml(), el('sign').checked, folder(), true)); });
     button('buttons', 'В PDF', function () { say('answer', ext.PrintReportInPDF(reportHtml(), el('sign').checked, folder(), true)); });
-    // The personal preview makes the report's document itself, for its recipients and outgoing number.
+    // The personal preview makes the report's document itself, for its recipients (the list as the report's recipient
+    // line reads it, RecipientsModel JSON) and outgoing number.
     button('buttons', 'Редактировать', function () {
-        var names = [];
-        for (var i = 0; i < recipients.list.length; i++) { names.push(recipients.list[i].title || ''); }
-        say('answer', personal ? ext.EditReport(names.join(', '), el('sign').checked, el('mailOut').value) : ext.EditReport(reportHtml(), el('sign').checked));
+        say('answer', personal ? ext.EditReport(JSON.stringify(recipients.list), el('sign').checked, el('mailOut').value) : ext.EditReport(reportHtml(), el('sign').checked));
     });
     button('buttons', 'В исходящие', function () { say('answer', ext.AddMailOut(JSON.stringify(recipients.list), el('mailOut').value)); });
     if (personal) {
