@@ -90,7 +90,9 @@ function previewStart() {
     });
     button('folderButtons', 'Открыть папку', function () { ext.OpenFolder(el('folder').value); });
     button('buttons', 'Обновить', loadReport);
-    button('buttons', 'В Word', function () { say('answer', ext.PrintReport(reportHtml(), el('sign').checked, folder(), true)); });
+    // The personal preview's Word report takes the storage it is made in (an AMAFileStorage name, its temporary report
+    // store by default) where the other takes the folder.
+    button('buttons', 'В Word', function () { say('answer', ext.PrintReport(reportHtml(), el('sign').checked, personal ? 'TempReportStore' : folder(), true)); });
     button('buttons', 'В PDF', function () { say('answer', ext.PrintReportInPDF(reportHtml(), el('sign').checked, folder(), true)); });
     // The personal preview makes the report's document itself, for its recipients (the list as the report's recipient
     // line reads it, RecipientsModel JSON) and outgoing number.
