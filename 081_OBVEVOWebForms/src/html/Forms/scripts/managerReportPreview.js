@@ -66,7 +66,7 @@ function previewStart() {
     loadReport();
     if (personal && ext.GetSupportActive() === 'false') { ext.ShowShowInactiveSupportWarning(); }
     var reload = function (id) { if (id) { answer(id, loadReport); } };
-    actions('dialogs', ['OpenManagerProps', 'OpenContactForm', 'OpenManagerProcedurePropsMainTab', 'OpenManagerProcedurePropsMainTabRestructuring',
+    actions('dialogs', ['OpenManagerProps', 'OpenManagerProcedurePropsMainTab', 'OpenManagerProcedurePropsMainTabRestructuring',
         'OpenManagerProcedurePropsInventoryInfo', 'OpenManagerProcedurePropsEstimateInfo', 'OpenManagerProcedurePropsRegistryOwner',
         'OpenManagerProcedurePropsManagerTeamTab', 'OpenManagerProcedurePropsAppealsTab', 'OpenManagerProcedurePropsMeasureTab',
         'OpenManagerProcedurePropsRegistrySummary', 'OpenManagerProcedurePropsMemoTab', 'EditFAResults',
@@ -80,9 +80,14 @@ function previewStart() {
     if (!personal) { actions('dialogs', ['OpenSuggestionVUForm'], reload); }
     if (personal && ext.GetOpenMassReportVisibility()) { actions('sections', ['OpenMassReportForm'], reload); }
     button('recipientButtons', 'Выбрать получателей', function () { ext.OnClickSelectDocumentRecipient(); });
+    // A contact picked or edited in the forms' dialogs is a recipient (the other preview answers JavaScriptSerializer's keys).
+    var contact = function (text) { var c = data(text) || {}; return c.title || c.Title ? { title: c.title || c.Title, address: c.address || c.Address || '', contact_id: String(c.contact_id || c.ContactId || '') } : null; };
+    button('recipientButtons', 'Контрагент', function () {
+        answer(ext.OpenContactForm(), function (text) { var c = contact(text); if (c) { recipients.list.push(c); fields('recipients', recipients); } });
+    });
     button('recipientButtons', 'Карточка получателя', function () {
         var r = recipients.list[recipients.list.length - 1];
-        if (r) { reload(ext.OpenContactProps(r.contact_id || r.id || '')); }
+        if (r) { answer(ext.OpenContactProps(r.contact_id || r.id || ''), function (text) { var c = contact(text); if (c) { r.title = c.title; r.address = c.address; fields('recipients', recipients); } }); }
     });
     button('recipientButtons', 'Контролирующий орган', function () { say('answer', ext.GetKO(regulationDebtor(report.должник))); });
     button('folderButtons', 'Выбрать папку', function () {
