@@ -54,7 +54,7 @@ function previewStart() {
         '<label>Папка <input id="folder"></label><div id="folderButtons"></div><div id="report"></div>' +
         (personal ? '<h4>Разделы отчёта</h4><div id="parts"></div>' : '') +
         '<h4>Разделы</h4><div id="settings"></div><div id="sections"></div><h4>Получатели</h4><div id="recipients"></div>' +
-        '<div id="recipientButtons"></div><h4>Данные отчёта</h4><div id="dialogs"></div><pre id="options"></pre><pre id="answer"></pre>' +
+        '<div id="recipientButtons"></div><div id="recipientChoice"></div><h4>Данные отчёта</h4><div id="dialogs"></div><pre id="options"></pre><pre id="answer"></pre>' +
         '<div id="buttons"></div>';
     el('mailOut').value = ext.GetMailOutNumber() || '';
     el('folder').value = ext.GetFoldersForReportDocs() || '';
@@ -79,7 +79,12 @@ function previewStart() {
         'OpenActionsSection', 'OpenMailsSection']);
     if (!personal) { actions('dialogs', ['OpenSuggestionVUForm'], reload); }
     if (personal && ext.GetOpenMassReportVisibility()) { actions('sections', ['OpenMassReportForm'], reload); }
-    button('recipientButtons', 'Выбрать получателей', function () { ext.OnClickSelectDocumentRecipient(); });
+    // The procedure's parties and creditors (the recipients' model, as the recipients page has it), one added per click.
+    button('recipientButtons', 'Выбрать получателей', function () {
+        var content = data(ext.GetContentModel()) || {};
+        ext.OnClickSelectDocumentRecipient();
+        table('recipientChoice', (content.allTypesResponse || []).concat(content.allCreditorResponse || []), function (r) { recipients.list.push(r); fields('recipients', recipients); });
+    });
     // A contact picked or edited in the forms' dialogs is a recipient (the other preview answers JavaScriptSerializer's keys).
     var contact = function (text) { var c = data(text) || {}; return c.title || c.Title ? { title: c.title || c.Title, address: c.address || c.Address || '', contact_id: String(c.contact_id || c.ContactId || '') } : null; };
     button('recipientButtons', 'Контрагент', function () {
