@@ -85,9 +85,11 @@ function field(box, obj, key) {
         input.onclick = function () { obj[key] = input.checked; };
     } else {
         input.value = value === null || value === undefined ? '' : value;
+        // A number field takes a decimal comma as typed in Russian (1500,5), which the bridges' serializers would not read.
         input.onchange = function () {
+            var number = input.value.replace(',', '.');
             if (input.value === '' && value === null) { obj[key] = null; }
-            else { obj[key] = typeof value === 'number' && input.value !== '' && !isNaN(input.value) ? Number(input.value) : input.value; }
+            else { obj[key] = typeof value === 'number' && input.value !== '' && !isNaN(number) ? Number(number) : input.value; }
         };
     }
     label.appendChild(document.createTextNode(key + ' '));
