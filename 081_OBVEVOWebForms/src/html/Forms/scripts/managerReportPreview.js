@@ -54,7 +54,7 @@ function previewStart() {
         '<label>Папка <input id="folder"></label><div id="folderButtons"></div><div id="report"></div>' +
         (personal ? '<h4>Разделы отчёта</h4><div id="parts"></div>' : '') +
         '<h4>Разделы</h4><div id="settings"></div><div id="sections"></div><h4>Получатели</h4><div id="recipients"></div>' +
-        '<div id="recipientButtons"></div><h4>Данные отчёта</h4><div id="dialogs"></div><pre id="options"></pre><pre id="answer"></pre>' +
+        '<div id="recipientButtons"></div><div id="recipientChoice"></div><h4>Данные отчёта</h4><div id="dialogs"></div><pre id="options"></pre><pre id="answer"></pre>' +
         '<div id="buttons"></div>';
     el('mailOut').value = ext.GetMailOutNumber() || '';
     el('folder').value = ext.GetFoldersForReportDocs() || '';
@@ -66,7 +66,7 @@ function previewStart() {
     loadReport();
     if (personal && ext.GetSupportActive() === 'false') { ext.ShowShowInactiveSupportWarning(); }
     var reload = function (id) { if (id) { answer(id, loadReport); } };
-    actions('dialogs', ['OpenManagerProps', 'OpenContactForm', 'OpenManagerProcedurePropsMainTab', 'OpenManagerProcedurePropsMainTabRestructuring',
+    actions('dialogs', ['OpenManagerProps', 'OpenManagerProcedurePropsMainTab', 'OpenManagerProcedurePropsMainTabRestructuring',
         'OpenManagerProcedurePropsInventoryInfo', 'OpenManagerProcedurePropsEstimateInfo', 'OpenManagerProcedurePropsRegistryOwner',
         'OpenManagerProcedurePropsManagerTeamTab', 'OpenManagerProcedurePropsAppealsTab', 'OpenManagerProcedurePropsMeasureTab',
         'OpenManagerProcedurePropsRegistrySummary', 'OpenManagerProcedurePropsMemoTab', 'EditFAResults',
@@ -79,10 +79,20 @@ function previewStart() {
         'OpenActionsSection', 'OpenMailsSection']);
     if (!personal) { actions('dialogs', ['OpenSuggestionVUForm'], reload); }
     if (personal && ext.GetOpenMassReportVisibility()) { actions('sections', ['OpenMassReportForm'], reload); }
-    button('recipientButtons', 'Выбрать получателей', function () { ext.OnClickSelectDocumentRecipient(); });
+    // The procedure's parties and creditors (the recipients' model, as the recipients page has it), one added per click.
+    button('recipientButtons', 'Выбрать получателей', function () {
+        var content = data(ext.GetContentModel()) || {};
+        ext.OnClickSelectDocumentRecipient();
+        table('recipientChoice', (content.allTypesResponse || []).concat(content.allCreditorResponse || []), function (r) { recipients.list.push(r); fields('recipients', recipients); });
+    });
+    // A contact picked or edited in the forms' dialogs is a recipient (the other preview answers JavaScriptSerializer's keys).
+    var contact = function (text) { var c = data(text) || {}; return c.title || c.Title ? { title: c.title || c.Title, address: c.address || c.Address || '', contact_id: String(c.contact_id || c.ContactId || '') } : null; };
+    button('recipientButtons', 'Контрагент', function () {
+        answer(ext.OpenContactForm(), function (text) { var c = contact(text); if (c) { recipients.list.push(c); fields('recipients', recipients); } });
+    });
     button('recipientButtons', 'Карточка получателя', function () {
         var r = recipients.list[recipients.list.length - 1];
-        if (r) { reload(ext.OpenContactProps(r.contact_id || r.id || '')); }
+        if (r) { answer(ext.OpenContactProps(r.contact_id || r.id || ''), function (text) { var c = contact(text); if (c) { r.title = c.title; r.address = c.address; fields('recipients', recipients); } }); }
     });
     button('recipientButtons', 'Контролирующий орган', function () { say('answer', ext.GetKO(regulationDebtor(report.должник))); });
     button('folderButtons', 'Выбрать папку', function () {
@@ -90,13 +100,14 @@ function previewStart() {
     });
     button('folderButtons', 'Открыть папку', function () { ext.OpenFolder(el('folder').value); });
     button('buttons', 'Обновить', loadReport);
-    button('buttons', 'В Word', function () { say('answer', ext.PrintReport(reportHtml(), el('sign').checked, folder(), true)); });
+    // The personal preview's Word report takes the storage it is made in (an AMAFileStorage name, its temporary report
+    // store by default) where the other takes the folder.
+    button('buttons', 'В Word', function () { say('answer', ext.PrintReport(reportHtml(), el('sign').checked, personal ? 'TempReportStore' : folder(), true)); });
     button('buttons', 'В PDF', function () { say('answer', ext.PrintReportInPDF(reportHtml(), el('sign').checked, folder(), true)); });
-    // The personal preview makes the report's document itself, for its recipients and outgoing number.
+    // The personal preview makes the report's document itself, for its recipients (the list as the report's recipient
+    // line reads it, RecipientsModel JSON) and outgoing number.
     button('buttons', 'Редактировать', function () {
-        var names = [];
-        for (var i = 0; i < recipients.list.length; i++) { names.push(recipients.list[i].title || ''); }
-        say('answer', personal ? ext.EditReport(names.join(', '), el('sign').checked, el('mailOut').value) : ext.EditReport(reportHtml(), el('sign').checked));
+        say('answer', personal ? ext.EditReport(JSON.stringify(recipients.list), el('sign').checked, el('mailOut').value) : ext.EditReport(reportHtml(), el('sign').checked));
     });
     button('buttons', 'В исходящие', function () { say('answer', ext.AddMailOut(JSON.stringify(recipients.list), el('mailOut').value)); });
     if (personal) {
