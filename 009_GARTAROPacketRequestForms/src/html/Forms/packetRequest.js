@@ -89,7 +89,8 @@ function outputs() {
         wait(ext.PrintEnvelopes(JSON.stringify(orgs), -1));
     };
     $('kind').onclick = function () { wait(ext.OpenPacketRequestKindForm()); };
-    $('debtor').onclick = function () { wait(ext.OpenDebtorProps(''), function (d) { if (d) { info.debtor = JSON.parse(d); } }); };
+    // OpenDebtorProps doubles each backslash of its JSON before the form escapes it again.
+    $('debtor').onclick = function () { wait(ext.OpenDebtorProps(''), function (d) { if (d) { info.debtor = JSON.parse(d.replace(/\\\\/g, '\\')); } }); };
     $('courtDoc').onclick = function () { ext.OpenProcedureDocCopy(); };
     $('close').onclick = function () { ext.Close(); };
 }
