@@ -273,7 +273,7 @@ public class PageScriptTests : IDisposable
     /// The creditors' meetings page with the view the section opens (132 AssemblyContentView over the AssemblyController,
     /// made without its constructor, whose registration with the window manager loads WPF) after the program's start
     /// (Program.Configure, the Russian culture): the manager's reception hours open in the page's fields and «Время приёма» saves them as
-    /// typed; a data mart the manager cannot reach ("False") offers none of its buttons. (The view's
+    /// typed (9:30, as the view writes it in that culture, as the 09:30 it reads); a data mart the manager cannot reach ("False") offers none of its buttons. (The view's
     /// CheckDatamartConnection reads the current licence first, which no test holds: here it answers as it does when
     /// the authorisation fails.)
     /// </summary>
@@ -283,7 +283,7 @@ public class PageScriptTests : IDisposable
         Guid debtorId = Guid.NewGuid(), type = new Guid("00000006-0000-0000-0000-000000000000");
         _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "ООО Должник"));
         _db.Insert("ManagerProcedure", ("manproc_id", Guid.NewGuid()), ("manager_id", _managerId), ("deptor_id", debtorId), ("procedure_id", type));
-        Scalar($"UPDATE Manager SET reception_time_begin = '2024-01-01 11:30', reception_time_end = '2024-01-01 19:00', default_post_address = 0, phone = '' WHERE manager_id = '{_managerId}'");
+        Scalar($"UPDATE Manager SET reception_time_begin = '2024-01-01 09:30', reception_time_end = '2024-01-01 19:00', default_post_address = 0, phone = '' WHERE manager_id = '{_managerId}'");
         Select(debtorId, type);
         var state = (WorkspaceState)AMABaseController.Instance.View.State;
         state.CurrentSection = "AssemblyCreditorSection";
@@ -300,11 +300,11 @@ public class PageScriptTests : IDisposable
                 state.ContentView = view;
                 using (var page = new PageScript(Page(PathHelper.AssemblyIndex), view))
                 {
-                    Assert.Equal("11:30", page.Run("el('reception').getElementsByTagName('input')[0].value"));
+                    Assert.Equal("9:30", page.Run("el('reception').getElementsByTagName('input')[0].value"));
                     page.Fill("конец", "18:30");
                     page.Press("Время приёма");
 
-                    Assert.Equal("11:30-18:30", Scalar($"SELECT to_char(reception_time_begin, 'HH24:MI-') || to_char(reception_time_end, 'HH24:MI') FROM Manager WHERE manager_id = '{_managerId}'"));
+                    Assert.Equal("09:30-18:30", Scalar($"SELECT to_char(reception_time_begin, 'HH24:MI-') || to_char(reception_time_end, 'HH24:MI') FROM Manager WHERE manager_id = '{_managerId}'"));
                     Assert.DoesNotContain("На сайт", page.Run("el('efrsb').textContent"));
                 }
             }

@@ -44,7 +44,9 @@ function assemblyStart() {
     var name = parse(ext.GetDebtorName()) || {}, address = parse(ext.GetDebtorAddress()) || {}, work = parse(ext.GetManagerWorkAddress()) || {};
     el('phone').appendChild(document.createTextNode(name.именительный + ', ' + address.полныйАдрес + '; ' + work.полныйАдрес + ', ' + ext.GetManagerPhone()));
     loadMeetings();
-    // The manager's reception hours (IntervalTime: начало, конец), edited here and saved as his defaults.
+    // The manager's reception hours (IntervalTime: начало, конец), edited here and saved as his defaults, as HH:mm
+    // (the view writes 9:30 in the program's culture).
+    function hhmm(time) { return ('0' + time).slice(-5); }
     var reception = fields('reception', parse(ext.GetDefaultReceptionTimeJson()) || {});
     el('inReport').onclick = function () { ext.SaveShowInManagerReportValue(el('inReport').checked, meetingId()); };
     var fresh = null;
@@ -77,7 +79,7 @@ function assemblyStart() {
         ext.SetTrueShowInManagerReportValueIfAddedQuestion(JSON.stringify(titles), meetingId());
         el('inReport').checked = !!ext.GetShowInManagerReportValue(meetingId());
     });
-    button('meetingButtons', 'Время приёма', function () { ext.SetDefaultReceptionTime(String(reception.начало), String(reception.конец)); });
+    button('meetingButtons', 'Время приёма', function () { ext.SetDefaultReceptionTime(hhmm(reception.начало), hhmm(reception.конец)); });
     button('meetingButtons', 'Выходные дни', function () { var d = new Date(); say(ext.GetHolidaysByDate(d.getFullYear(), d.getMonth() + 1)); });
     actions('members', ['ContactAllLookup', 'ContactOneLookup', 'GetRepresentatives', 'GetSRO', 'GetDebtorHeir', 'GetPhysicFIOAndAddress',
         'GetRosreestr', 'GetTemplatesByGroup', 'GetCountWorker', 'GetJudgeInfo', 'GetProcedureId'], say);
