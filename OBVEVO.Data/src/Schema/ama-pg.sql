@@ -2,7 +2,6 @@
 -- and writes, with the fixed reference rows whose ids DBCommon.GetGuid returns (the enum value is
 -- the first group of the id). Create an empty database and run this file in it:
 --   createdb ama && psql -d ama -v ON_ERROR_STOP=1 -f OBVEVO.Data/src/Schema/ama-pg.sql
--- Each part of the data layer adds its tables as a section of its own, below the last one.
 
 -- ===== System =====================================================================
 -- Key/value settings of the database. VERSION is the database version the program checks
@@ -21,7 +20,9 @@ CREATE TABLE ProcedureList (
     shortname    varchar(50),
     readablename varchar(255),
     parent_id    uuid REFERENCES ProcedureList (procedure_id),
-    custom       boolean NOT NULL DEFAULT false
+    custom       boolean NOT NULL DEFAULT false,
+    managertitle text,
+    padezh_name  text
 );
 INSERT INTO ProcedureList (procedure_id, name, shortname) VALUES
     ('00000001-0000-0000-0000-000000000000', 'Наблюдение', 'Н'),
@@ -35,11 +36,26 @@ INSERT INTO ProcedureList (procedure_id, name, shortname) VALUES
     ('00000009-0000-0000-0000-000000000000', 'Реструктуризация долгов', 'РД'),
     ('0000000a-0000-0000-0000-000000000000', 'Реализация имущества', 'РИ'),
     ('0000000b-0000-0000-0000-000000000000', 'Умерший должник', 'УД');
+-- The manager's title and the kind's name in the genitive for the system procedure kinds (texts of messages).
+UPDATE ProcedureList SET managertitle = 'временный управляющий', padezh_name = 'наблюдения' WHERE shortname = 'Н' AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'конкурсный управляющий', padezh_name = 'конкурсного производства' WHERE shortname IN ('КП', 'ОД') AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'внешний управляющий', padezh_name = 'внешнего управления' WHERE shortname = 'ВУ' AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'финансовый управляющий', padezh_name = 'реструктуризации долгов' WHERE shortname = 'РД' AND NOT custom;
+UPDATE ProcedureList SET managertitle = 'финансовый управляющий', padezh_name = 'реализации имущества' WHERE shortname IN ('РИ', 'УД') AND NOT custom;
 
 -- ===== Reference: contact types (DBCommon.ContactType) ===============================
 CREATE TABLE ContactType (
     type_id uuid PRIMARY KEY,
-    name    varchar(255)
+    name    varchar(255),
+    bank boolean,
+    commissioner boolean,
+    company boolean,
+    judg boolean,
+    other boolean,
+    person boolean,
+    press boolean,
+    selfcontrol boolean,
+    tax boolean
 );
 INSERT INTO ContactType (type_id, name) VALUES
     ('00000001-0000-0000-0000-000000000000', 'Физическое лицо'),
@@ -51,6 +67,11 @@ INSERT INTO ContactType (type_id, name) VALUES
     ('00000007-0000-0000-0000-000000000000', 'Налоговый орган'),
     ('00000008-0000-0000-0000-000000000000', 'Уполномоченный орган'),
     ('00000009-0000-0000-0000-000000000000', 'СРО');
+UPDATE ContactType SET person = (type_id = '00000001-0000-0000-0000-000000000000'), judg = (type_id = '00000002-0000-0000-0000-000000000000'),
+    company = (type_id = '00000003-0000-0000-0000-000000000000'), press = (type_id = '00000004-0000-0000-0000-000000000000'),
+    other = (type_id = '00000005-0000-0000-0000-000000000000'), bank = (type_id = '00000006-0000-0000-0000-000000000000'),
+    tax = (type_id = '00000007-0000-0000-0000-000000000000'), commissioner = (type_id = '00000008-0000-0000-0000-000000000000'),
+    selfcontrol = (type_id = '00000009-0000-0000-0000-000000000000');
 
 -- ===== Contacts (read by the duplicate-contact tool 034 through SELRERA) =====================
 -- The contact book and the lists the duplicate search loads with it. Columns as SELRERA.DAL
@@ -96,28 +117,61 @@ CREATE TABLE Contact (
     passport_given     text,
     account_contact_id uuid,
     director           varchar(255),
-    shortname          varchar(255)
+    shortname          varchar(255),
+    attach             boolean,
+    bank               uuid,
+    country            text,
+    country2           text,
+    date_birth         timestamp,
+    fulladdress        text,
+    id_region          integer,
+    id_region_postal   integer,
+    main_bank_id       uuid,
+    -- The courts' register revision and case-number prefix, kept on their Contact rows (032 CourtContactDao).
+    revision           bigint,
+    number_prefix      varchar(255)
 );
 
 -- Categories of persons' identity documents and accounts (Contact.passport_id points here).
 CREATE TABLE AccountCategory (
     category_id   uuid PRIMARY KEY,
     category_name varchar(255),
-    category_type varchar(50)
+    category_type varchar(50),
+    name          text,
+    name_income   text,
+    name_read     text,
+    -- An account category has its own name in the expense list (name_outcome), beside the income name.
+    name_outcome  text
 );
+-- The identity document a new person gets (AccountCategoryBO.PassportID; category_type P).
+INSERT INTO AccountCategory (category_id, category_name, category_type) VALUES
+    ('a0000001-0000-0000-0000-000000000000', 'Паспорт гражданина Российской Федерации', 'P');
 
 -- Users of the program; the first one authors merged contacts that have no author.
 CREATE TABLE UserList (
     user_id uuid PRIMARY KEY,
-    sync_id uuid
+    sync_id uuid,
+    accesslevel integer,
+    account_summary_settings text,
+    data_exchange_finish timestamp,
+    data_exchange_settings text,
+    email text,
+    fullname text,
+    login text,
+    manager_id uuid,
+    notify_about_task text,
+    open_create_form_claim_cur boolean,
+    password text,
+    position text,
+    scheduller_options text,
+    settings_auto_exclude_living_wage smallint
 );
 
 -- ===== DataSets and TableAdapters =====================================================
 -- The tables behind the typed DataSets (DataSets/<family>/*.xsd), one section per family, in
 -- plain types (uuid for Guid columns). The names a Fill
 -- takes from other tables (p_name, ContactTypeName …) and the columns starting with "_" that
--- the code computes are not columns of the tables. Tables an earlier section creates get the
--- missing columns; ContactType gets the kind flags of its rows.
+-- the code computes are not columns of the tables.
 -- ===== DataSet family: Account ===============================================================
 CREATE TABLE AccountTransaction (
     transaction_id uuid NOT NULL,
@@ -151,6 +205,7 @@ CREATE TABLE AccountTransaction (
     subcategory text,
     transaction_date timestamp,
     transaction_type integer,
+    manproc_id uuid,
     PRIMARY KEY (transaction_id)
 );
 CREATE TABLE Account (
@@ -163,16 +218,17 @@ CREATE TABLE Account (
     manproc_id uuid,
     notes text,
     undistributed text,
+    -- The author (the procedure import, 104 ImportProcedureController, sets the importing user).
+    author uuid,
     PRIMARY KEY (account_id)
 );
-ALTER TABLE AccountCategory ADD COLUMN name text;
-ALTER TABLE AccountCategory ADD COLUMN name_income text;
-ALTER TABLE AccountCategory ADD COLUMN name_read text;
+-- A procedure's budget, its lines and the kinds of lines.
 CREATE TABLE Budget (
     budget_id uuid NOT NULL,
     date_composition timestamp,
     date_modification timestamp,
     date_planned timestamp,
+    manproc_id uuid,
     PRIMARY KEY (budget_id)
 );
 CREATE TABLE BudgetItem (
@@ -181,13 +237,15 @@ CREATE TABLE BudgetItem (
     itemtype_id uuid,
     projected_expense numeric,
     real_expense numeric,
-    total_expense numeric
+    total_expense numeric,
+    budgetitem_id uuid PRIMARY KEY
 );
 CREATE TABLE BudgetItemType (
     custom boolean,
     expense_type integer,
     name text,
-    procedure_id uuid
+    procedure_id uuid,
+    itemtype_id uuid PRIMARY KEY
 );
 CREATE TABLE BudgetSettings (
     category_id uuid,
@@ -236,6 +294,8 @@ CREATE TABLE ActionStatus (
     manproc_id uuid,
     planned_date timestamp
 );
+-- The tasks of the planning calendar as GARTARO.Domain.Appointment holds them (columns as 032's
+-- ProcedurePlanningDao writes them; ref_id is the action or meeting a task stands for).
 CREATE TABLE Appointments (
     appointment_date timestamp,
     appointment_end_date timestamp,
@@ -249,7 +309,21 @@ CREATE TABLE Appointments (
     send_to_google_calendar boolean,
     short_description text,
     task_status integer,
-    type smallint
+    type smallint,
+    appointment_id uuid PRIMARY KEY DEFAULT gen_random_uuid(),
+    description text,
+    law_text text,
+    notes text,
+    debtor_name text,
+    ref_id uuid,
+    priority integer,
+    tag integer,
+    updated_date timestamp,
+    is_unread boolean,
+    url text,
+    address text,
+    hearing_place text,
+    casenumber text
 );
 CREATE TABLE Messages (
     date_created timestamp,
@@ -258,6 +332,13 @@ CREATE TABLE Messages (
     object_id uuid,
     object_type smallint,
     title text,
+    -- Whose message list a message stands in, and the messages the user deleted.
+    user_id uuid,
+    is_deleted boolean,
+    -- The reminder a procedure registration writes (032 MessageNotifier): its kind, due date and reference.
+    type smallint,
+    object_date timestamp,
+    reference_id text,
     PRIMARY KEY (message_id)
 );
 
@@ -293,6 +374,9 @@ CREATE TABLE Assembly (
     post_index text,
     show_in_manager_report boolean,
     type integer,
+    -- The meeting's address and note (copied by 004 MoveRItoUD).
+    assembly_address text,
+    assembly_note text,
     PRIMARY KEY (assembly_id)
 );
 CREATE TABLE AssemblyRepresentative (
@@ -307,6 +391,8 @@ CREATE TABLE AssemblyRepresentative (
     passport text,
     repr_id uuid NOT NULL,
     status integer DEFAULT 0,
+    -- The representative's default flag (copied by 004 MoveRItoUD).
+    is_default boolean,
     PRIMARY KEY (repr_id)
 );
 
@@ -326,29 +412,6 @@ CREATE TABLE Building (
     province text,
     PRIMARY KEY (building_id)
 );
-ALTER TABLE Contact ADD COLUMN attach boolean;
-ALTER TABLE Contact ADD COLUMN bank uuid;
-ALTER TABLE Contact ADD COLUMN country text;
-ALTER TABLE Contact ADD COLUMN country2 text;
-ALTER TABLE Contact ADD COLUMN date_birth timestamp;
-ALTER TABLE Contact ADD COLUMN fulladdress text;
-ALTER TABLE Contact ADD COLUMN id_region integer;
-ALTER TABLE Contact ADD COLUMN id_region_postal integer;
-ALTER TABLE Contact ADD COLUMN main_bank_id uuid;
-ALTER TABLE ContactType ADD COLUMN bank boolean;
-ALTER TABLE ContactType ADD COLUMN commissioner boolean;
-ALTER TABLE ContactType ADD COLUMN company boolean;
-ALTER TABLE ContactType ADD COLUMN judg boolean;
-ALTER TABLE ContactType ADD COLUMN other boolean;
-ALTER TABLE ContactType ADD COLUMN person boolean;
-ALTER TABLE ContactType ADD COLUMN press boolean;
-ALTER TABLE ContactType ADD COLUMN selfcontrol boolean;
-ALTER TABLE ContactType ADD COLUMN tax boolean;
-UPDATE ContactType SET person = (type_id = '00000001-0000-0000-0000-000000000000'), judg = (type_id = '00000002-0000-0000-0000-000000000000'),
-    company = (type_id = '00000003-0000-0000-0000-000000000000'), press = (type_id = '00000004-0000-0000-0000-000000000000'),
-    other = (type_id = '00000005-0000-0000-0000-000000000000'), bank = (type_id = '00000006-0000-0000-0000-000000000000'),
-    tax = (type_id = '00000007-0000-0000-0000-000000000000'), commissioner = (type_id = '00000008-0000-0000-0000-000000000000'),
-    selfcontrol = (type_id = '00000009-0000-0000-0000-000000000000');
 CREATE TABLE Worker (
     a_address text,
     city text,
@@ -367,10 +430,16 @@ CREATE TABLE Worker (
     region1 text,
     sex boolean,
     worker_id uuid NOT NULL,
+    -- A worker's SNILS (032's WorkerDAO writes it beside WorkerBO's rows).
+    snils text,
     PRIMARY KEY (worker_id)
 );
 
 -- ===== DataSet family: CreditorRegistry ======================================================
+-- The creditors' claims registry (read by the GARTARO current-claims, meetings and property parts).
+-- One registry entry per creditor and queue of a procedure; claims hang under it, payments under
+-- the claims. queue: 1-3 register queues (part 1 secured, 2 unsecured), 4x/50 claims that do not
+-- vote, 10/100 builders' claims, 11-15 current (post-petition) claims of queues 1-5.
 CREATE TABLE CreditorRegistry (
     registry_id uuid NOT NULL,
     account text,
@@ -400,6 +469,13 @@ CREATE TABLE CreditorRegistry (
     requisites text,
     root_id uuid,
     save_changed_date timestamp,
+    -- A registry left out of the creditors' meeting's vote count (OBVEVO.Model.Assembly, JsonDBFactory).
+    to_calculation boolean,
+    -- The procedure import (104 ImportProcedureController) links imported registry rows in order.
+    prev_id uuid,
+    next_id uuid,
+    -- The creditor's bank personal account (copied by 004 MoveRItoUD).
+    creditor_bank_licschet text,
     PRIMARY KEY (registry_id)
 );
 CREATE TABLE CreditorClaim (
@@ -469,6 +545,8 @@ CREATE TABLE CreditorClaim (
     status integer,
     transaction_id uuid,
     votcommon_guid text,
+    -- A claim's change waiting for the building creditors' meeting (OBVEVO.Model.Assembly, JsonDBFactory).
+    has_update boolean,
     PRIMARY KEY (claim_id)
 );
 CREATE TABLE CreditorClaimHistory (
@@ -489,6 +567,8 @@ CREATE TABLE CreditorClaimHistory (
     root_id uuid,
     sum_paid numeric DEFAULT 0,
     sum_rest numeric,
+    -- The previous repayment record a repayment follows (032 CreditorClaimHistoryMapper, BuildingMassRepaymentBO)
+    prev_id uuid,
     PRIMARY KEY (hist_id)
 );
 CREATE TABLE CreditorClaimPawn (
@@ -500,6 +580,9 @@ CREATE TABLE CreditorClaimPawn (
     pawn_id uuid NOT NULL,
     pawn_sum numeric,
     root_id uuid,
+    -- The procedure import (104 ImportProcedureController) links imported pledges in order.
+    prev_id uuid,
+    next_id uuid,
     PRIMARY KEY (pawn_id)
 );
 CREATE TABLE ItemListCreditorClaim (
@@ -533,6 +616,12 @@ CREATE TABLE DataExchange (
     manproc_id uuid NOT NULL,
     outcome_source_type integer,
     send_km_for_bidding boolean,
+    -- The hash of the file last sent to the data mart for a procedure (DataExchangeBO.UpdateDataMartFileHash).
+    datamart_file_hash text,
+    -- The last collection of control persons from the service (MimelioControlPersonBO).
+    control_person_task_id text,
+    control_person_data_hash text,
+    control_person_load_date timestamp,
     PRIMARY KEY (manproc_id)
 );
 CREATE TABLE Manager (
@@ -612,6 +701,11 @@ CREATE TABLE Manager (
     sro_address_json text,
     sro_inn text,
     sro_ogrn text,
+    -- The manager's account at the post's sending service (109 PacketRequestDAO reads them with every manager) and
+    -- the public offers he accepted, as the number 032's RegisterTempDAO writes beside the two flags.
+    rpss_api_id text,
+    rpss_api_token text,
+    is_accept_status smallint,
     PRIMARY KEY (manager_id)
 );
 CREATE TABLE DataExchangeLog (
@@ -626,10 +720,12 @@ CREATE TABLE DataExchangeLog (
 );
 
 -- ===== DataSet family: Deptor ================================================================
+-- Kinds of claims (commitment_id of a claim); non_voting kinds give no vote at meetings.
 CREATE TABLE Commitment (
     commitment_id uuid NOT NULL,
     commitment_name text,
     non_voting boolean DEFAULT false,
+    name varchar(255),
     PRIMARY KEY (commitment_id)
 );
 CREATE TABLE DebtorBankCard (
@@ -665,6 +761,8 @@ CREATE TABLE DeptorAccount (
     is_close boolean,
     open_date timestamp,
     starting_balance double precision,
+    -- The new sync_id the procedure import (104 ImportProcedureController) gives a debtor's account.
+    sync_id uuid,
     PRIMARY KEY (deptor_account_id)
 );
 CREATE TABLE DeptorContacts (
@@ -745,6 +843,14 @@ CREATE TABLE Deptor (
     territoryfactor double precision,
     transfer_living_wage_kind integer,
     use_fact_region_for_living_wage boolean,
+    -- A debtor whose case is closed (DeptorBO.Close, DeptorBO.GetOpened).
+    closed boolean NOT NULL DEFAULT false,
+    -- 032 GARTARO.Data.CS: the draft debtor of a procedure registration (RegisterTempDAO.CreateTempDebtor)
+    -- and its director (CourtRecordWriter.InsertDebtor; DeptorDS, the debtor form)
+    manager_type integer,
+    manager_lastname text,
+    manager_firstname text,
+    manager_middlename text,
     PRIMARY KEY (deptor_id)
 );
 CREATE TABLE DeptorsDebt (
@@ -804,6 +910,8 @@ CREATE TABLE DeptorsDebt (
     Summ double precision,
     WriteBase text,
     WriteDate timestamp,
+    -- A debtor's debt shown on the data mart for the bidding (DeptorDebtsBO.UpdateAtDMForBiddingByItemId).
+    at_dm_for_bidding boolean NOT NULL DEFAULT false,
     PRIMARY KEY (ID)
 );
 CREATE TABLE DeptorsProperty (
@@ -814,7 +922,11 @@ CREATE TABLE DeptorsProperty (
     PropOwner text,
     PropPriceBalance numeric,
     PropPriceEstimation numeric,
-    PropPricePermanent numeric
+    PropPricePermanent numeric,
+    -- The key of a debtor's property row (DeptorsPropertyBO.GetByID/Delete).
+    ID uuid PRIMARY KEY,
+    -- The author of third-party property (copied by 004 MoveRItoUD).
+    author uuid
 );
 
 -- ===== DataSet family: Document ==============================================================
@@ -823,6 +935,14 @@ CREATE TABLE CourtDocuments (
     id uuid NOT NULL,
     manproc_id uuid,
     type smallint,
+    -- What the court acts tell (GARTARO.Domain.CourtDocInfo).
+    name text,
+    publish_date timestamp,
+    include_type integer,
+    case_number text,
+    in_file_storage boolean,
+    casebook_doc_id uuid,
+    is_claims_saved boolean,
     PRIMARY KEY (id)
 );
 CREATE TABLE DocumentArchive (
@@ -838,6 +958,8 @@ CREATE TABLE DocumentArchive (
     row_id uuid,
     type smallint,
     zipped_data text,
+    -- The content of the generation a generated document came from.
+    generation_data bytea,
     PRIMARY KEY (id)
 );
 CREATE TABLE Document (
@@ -857,11 +979,17 @@ CREATE TABLE Document (
     r_name text,
     template text,
     type integer,
+    -- Templates taken out of the lists, and the system template a user's one was made from.
+    excluded boolean,
+    ref_document_id uuid,
     PRIMARY KEY (document_id)
 );
 CREATE TABLE DocumentGroup (
     name text,
-    visible boolean
+    visible boolean,
+    -- The groups of documents by their id (10, 13 creditors' meetings, 14, 15 meetings on
+    -- buildings, 16 workers', 17 committee; "Бланки" and "Шапки" hold blanks and headers).
+    documentgroup_id uuid PRIMARY KEY
 );
 CREATE TABLE DocumentGroupValues (
     action_id uuid,
@@ -1067,6 +1195,8 @@ CREATE TABLE ItemGroup (
     parent_group_id uuid,
     report_order_by integer,
     showall boolean DEFAULT false,
+    -- The author (the procedure import, 104 ImportProcedureController, sets the importing user).
+    author uuid,
     PRIMARY KEY (group_id)
 );
 CREATE TABLE ItemList (
@@ -1171,6 +1301,10 @@ CREATE TABLE MailIn (
     send_mail_id uuid,
     sender text,
     type_reply integer,
+    -- The contact and document texts and receive date (copied by 004 MoveRItoUD).
+    contact_data text,
+    document_info text,
+    receive_date timestamp,
     PRIMARY KEY (mail_id)
 );
 CREATE TABLE MailOrder (
@@ -1184,6 +1318,8 @@ CREATE TABLE MailOrder (
     send_date timestamp,
     PRIMARY KEY (mail_id)
 );
+-- Agreements, orders and other documents are MailOther rows (document_type 3, 4, 5:
+-- DBCommon.MailTypeEnum); the MailAgreement and MailOrder DataSets read them from there.
 CREATE TABLE MailOther (
     mail_id uuid NOT NULL,
     author uuid,
@@ -1196,6 +1332,7 @@ CREATE TABLE MailOther (
     original_document_id uuid,
     send_date timestamp,
     summ numeric,
+    has_pinned_file boolean,
     PRIMARY KEY (mail_id)
 );
 CREATE TABLE MailOut (
@@ -1247,6 +1384,15 @@ CREATE TABLE MailOut (
     type_envelope text,
     type_request integer,
     weight integer,
+    -- The parent letter, contact and document texts and delivery, reply and reminder dates (as 001's
+    -- MailOut updates bind them), which the move of an estate sale into a deceased's-estate procedure
+    -- (004 MoveRItoUD) copies server-side.
+    parent_id uuid,
+    contact_data text,
+    document_info text,
+    delivery_date timestamp,
+    reply_date timestamp,
+    remember_date timestamp,
     PRIMARY KEY (mail_id)
 );
 CREATE TABLE MailRegistry (
@@ -1268,6 +1414,10 @@ CREATE TABLE MailRegistry (
     type_envelope text,
     type_notification text,
     type_payment text,
+    -- Who made a register of outgoing mail (AccessInspector.SetRowAuthor).
+    author uuid,
+    -- The register's track number (copied by 004 MoveRItoUD).
+    post_track_number text,
     PRIMARY KEY (registry_id)
 );
 
@@ -1283,27 +1433,20 @@ CREATE TABLE Header (
     logo_height bigint,
     PRIMARY KEY (manager_id)
 );
+-- The journal of the users' actions (LogsBO, LogsController): who did it, to which record, with which file.
 CREATE TABLE Logs (
     act_event text,
     date_change timestamp,
     description text,
     manproc_id uuid,
-    name_section text
+    name_section text,
+    log_id uuid PRIMARY KEY,
+    user_id uuid,
+    table_name text,
+    record_id uuid,
+    document_id uuid,
+    file_path text
 );
-ALTER TABLE UserList ADD COLUMN accesslevel integer;
-ALTER TABLE UserList ADD COLUMN account_summary_settings text;
-ALTER TABLE UserList ADD COLUMN data_exchange_finish timestamp;
-ALTER TABLE UserList ADD COLUMN data_exchange_settings text;
-ALTER TABLE UserList ADD COLUMN email text;
-ALTER TABLE UserList ADD COLUMN fullname text;
-ALTER TABLE UserList ADD COLUMN login text;
-ALTER TABLE UserList ADD COLUMN manager_id uuid;
-ALTER TABLE UserList ADD COLUMN notify_about_task text;
-ALTER TABLE UserList ADD COLUMN open_create_form_claim_cur boolean;
-ALTER TABLE UserList ADD COLUMN password text;
-ALTER TABLE UserList ADD COLUMN position text;
-ALTER TABLE UserList ADD COLUMN scheduller_options text;
-ALTER TABLE UserList ADD COLUMN settings_auto_exclude_living_wage smallint;
 
 -- ===== DataSet family: ManagerProcedure ======================================================
 CREATE TABLE ManagerProcedure (
@@ -1385,6 +1528,20 @@ CREATE TABLE ManagerProcedure (
     verdict_def_id text,
     verdict_id text,
     worker_assembly_id uuid,
+    -- When the user last switched to a procedure (ManagerProcedureBO.UpdateAMAProcedureSwitchDate;
+    -- the closing of long-unused procedures reads it).
+    gartaro_procedure_switch_date timestamp,
+    -- The date the program closed a procedure (032's deleted-procedures list beside gartaro_procedure_switch_date)
+    gartaro_procedure_close_date timestamp,
+    -- The financial analysis conclusions of a procedure, one JSON text (032's FA Storage).
+    finanaliz_results text,
+    -- The list of documents attached to the manager's report (legal entities; JSON list written by its form, read by the report).
+    attached_report_docs text,
+    -- A procedure's deposit actions are finished, as the deposit form's check box sets it beside info_about_deposit.
+    is_deposit_actions_finished boolean,
+    -- The Kommersant notice of a procedure: its text and the date it was sent (107 PGKommersantMessagesDAO, 134 rsks bind).
+    submit_date timestamp,
+    submit_message text,
     PRIMARY KEY (manproc_id)
 );
 CREATE TABLE ManagerProcedureTeam (
@@ -1426,14 +1583,6 @@ CREATE TABLE ManagerProcedureTeam (
     termination_agreement text,
     PRIMARY KEY (team_id)
 );
-ALTER TABLE ProcedureList ADD COLUMN managertitle text;
-ALTER TABLE ProcedureList ADD COLUMN padezh_name text;
--- The manager's title and the kind's name in the genitive for the system procedure kinds (texts of messages).
-UPDATE ProcedureList SET managertitle = 'временный управляющий', padezh_name = 'наблюдения' WHERE shortname = 'Н' AND NOT custom;
-UPDATE ProcedureList SET managertitle = 'конкурсный управляющий', padezh_name = 'конкурсного производства' WHERE shortname IN ('КП', 'ОД') AND NOT custom;
-UPDATE ProcedureList SET managertitle = 'внешний управляющий', padezh_name = 'внешнего управления' WHERE shortname = 'ВУ' AND NOT custom;
-UPDATE ProcedureList SET managertitle = 'финансовый управляющий', padezh_name = 'реструктуризации долгов' WHERE shortname = 'РД' AND NOT custom;
-UPDATE ProcedureList SET managertitle = 'финансовый управляющий', padezh_name = 'реализации имущества' WHERE shortname IN ('РИ', 'УД') AND NOT custom;
 -- Stored declensions of names (GARTARO.NameDeclension.Data), JSON of DeclensionFIOInfo by Deptor/Manager.declension_id.
 CREATE TABLE NameDeclension (
     declension_id uuid PRIMARY KEY,
@@ -1548,7 +1697,15 @@ CREATE TABLE ElrolorMessages (
     body text,
     publish_date timestamp,
     message_type text,
-    message_number text
+    message_number text,
+    -- The EFRSB messages loaded for the debtors by their number and what the court decided
+    -- (OBVEVO.Domain.Efrsb.FedresursMessageRecord; 026 reads message_guid and arbitral_decree_type).
+    message_id serial,
+    message_guid uuid,
+    arbitral_decree_type smallint,
+    decision_type text,
+    -- A loaded EFRSB message the data exchange has made its planning task from (ElrolorAppointmentsBO).
+    is_processed boolean NOT NULL DEFAULT false
 );
 
 -- ===== Debtor's family (GARTARO.Debtor.Main DebtorFamilyDAO) ===============================
@@ -1610,25 +1767,7 @@ CREATE TABLE Report (
     is_added_in_background_task boolean NOT NULL DEFAULT false
 );
 
--- ===== Creditors' claims registry (read by the GARTARO current-claims, meetings and property parts) =====
--- One registry entry per creditor and queue of a procedure; claims hang under it, payments under
--- the claims. queue: 1-3 register queues (part 1 secured, 2 unsecured), 4x/50 claims that do not
--- vote, 10/100 builders' claims, 11-15 current (post-petition) claims of queues 1-5.
-
--- Kinds of claims (commitment_id of a claim); non_voting kinds give no vote at meetings.
--- Commitment stands above: its further columns.
-ALTER TABLE Commitment ADD COLUMN IF NOT EXISTS name varchar(255);
-
--- Money transactions of the procedure, as far as the claim payments read them.
--- AccountTransaction stands above: its further columns.
-ALTER TABLE AccountTransaction ADD COLUMN IF NOT EXISTS manproc_id uuid;
-
--- ===== BOs: managers, users, procedures =================================================
--- When the user last switched to a procedure (ManagerProcedureBO.UpdateAMAProcedureSwitchDate;
--- the closing of long-unused procedures reads it).
-ALTER TABLE ManagerProcedure ADD COLUMN gartaro_procedure_switch_date timestamp;
--- The hash of the file last sent to the data mart for a procedure (DataExchangeBO.UpdateDataMartFileHash).
-ALTER TABLE DataExchange ADD COLUMN datamart_file_hash text;
+-- ===== BOs: news, managers, procedures ==================================================
 -- The news the program received (NewsBO; news_id is the object_id of its message).
 CREATE TABLE News (
     news_id uuid PRIMARY KEY,
@@ -1648,41 +1787,12 @@ CREATE TABLE ProcedureLink (
     link_type integer NOT NULL,
     PRIMARY KEY (manproc_id, link_type)
 );
--- The journal of the users' actions (LogsBO, LogsController): who did it, to which record, with which file.
-ALTER TABLE Logs ADD COLUMN log_id uuid PRIMARY KEY;
-ALTER TABLE Logs ADD COLUMN user_id uuid;
-ALTER TABLE Logs ADD COLUMN table_name text;
-ALTER TABLE Logs ADD COLUMN record_id uuid;
-ALTER TABLE Logs ADD COLUMN document_id uuid;
-ALTER TABLE Logs ADD COLUMN file_path text;
 
--- ===== BOs: correspondence, accounts, budgets =====================================
--- Agreements, orders and other documents are MailOther rows (document_type 3, 4, 5:
--- DBCommon.MailTypeEnum); the MailAgreement and MailOrder DataSets read them from there.
-ALTER TABLE MailOther ADD COLUMN IF NOT EXISTS has_pinned_file boolean;
--- Who made a register of outgoing mail (AccessInspector.SetRowAuthor).
-ALTER TABLE MailRegistry ADD COLUMN IF NOT EXISTS author uuid;
--- The identity document a new person gets (AccountCategoryBO.PassportID; category_type P).
-INSERT INTO AccountCategory (category_id, category_name, category_type) VALUES
-    ('a0000001-0000-0000-0000-000000000000', 'Паспорт гражданина Российской Федерации', 'P');
--- A procedure's budget, the ids of its lines and of the kinds of lines.
-ALTER TABLE Budget ADD COLUMN IF NOT EXISTS manproc_id uuid;
-ALTER TABLE BudgetItem ADD COLUMN IF NOT EXISTS budgetitem_id uuid PRIMARY KEY;
-ALTER TABLE BudgetItemType ADD COLUMN IF NOT EXISTS itemtype_id uuid PRIMARY KEY;
-
--- ===== BOs: meetings, documents, court acts =============================================
--- The groups of documents by their id (10, 13 creditors' meetings, 14, 15 meetings on
--- buildings, 16 workers', 17 committee; "Бланки" and "Шапки" hold blanks and headers).
-ALTER TABLE DocumentGroup ADD COLUMN IF NOT EXISTS documentgroup_id uuid PRIMARY KEY;
--- Templates taken out of the lists, and the system template a user's one was made from.
-ALTER TABLE Document ADD COLUMN IF NOT EXISTS excluded boolean;
-ALTER TABLE Document ADD COLUMN IF NOT EXISTS ref_document_id uuid;
--- A generated document keeps its file's bytes (compressed when zipped_data) and the content of
--- the generation it came from.
+-- ===== BOs: documents ===================================================================
+-- A generated document keeps its file's bytes (compressed when zipped_data).
 ALTER TABLE DocumentArchive ALTER COLUMN document TYPE bytea USING NULL;
 ALTER TABLE DocumentArchive ALTER COLUMN zipped_data TYPE boolean USING NULL;
 ALTER TABLE DocumentArchive ALTER COLUMN last_updated TYPE timestamp USING NULL;
-ALTER TABLE DocumentArchive ADD COLUMN IF NOT EXISTS generation_data bytea;
 -- The parameters of a document template (the parameters themselves stand in Params).
 CREATE TABLE DocumentParams (
     document_id uuid NOT NULL,
@@ -1701,41 +1811,7 @@ CREATE TABLE DocumentParamValues (
     param_value text,
     generation_date timestamp
 );
--- What the court acts tell (GARTARO.Domain.CourtDocInfo).
-ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS name text;
-ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS publish_date timestamp;
-ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS include_type integer;
-ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS case_number text;
-ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS in_file_storage boolean;
-ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS casebook_doc_id uuid;
-ALTER TABLE CourtDocuments ADD COLUMN IF NOT EXISTS is_claims_saved boolean;
 
--- ===== BO part C: plans, tasks, messages ========================================================
--- The tasks of the planning calendar as GARTARO.Domain.Appointment holds them (columns as 032's
--- ProcedurePlanningDao writes them; ref_id is the action or meeting a task stands for).
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS appointment_id uuid PRIMARY KEY DEFAULT gen_random_uuid();
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS description text;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS law_text text;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS notes text;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS debtor_name text;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS ref_id uuid;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS priority integer;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS tag integer;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS updated_date timestamp;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS is_unread boolean;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS url text;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS address text;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS hearing_place text;
-ALTER TABLE Appointments ADD COLUMN IF NOT EXISTS casenumber text;
--- Whose message list a message stands in, and the messages the user deleted.
-ALTER TABLE Messages ADD COLUMN IF NOT EXISTS user_id uuid;
-ALTER TABLE Messages ADD COLUMN IF NOT EXISTS is_deleted boolean;
--- The EFRSB messages loaded for the debtors by their number and what the court decided
--- (OBVEVO.Domain.Efrsb.FedresursMessageRecord; 026 reads message_guid and arbitral_decree_type).
-ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS message_id serial;
-ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS message_guid uuid;
-ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS arbitral_decree_type smallint;
-ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS decision_type text;
 -- ===== Creditors' statements of current claims (GARTARO.CreditorRegistry ACAPStatementDAO) ===
 -- review_sent holds ReviewSentStatuses; the EFRSB notice of a statement is an EfrsbDemand row (item_id).
 CREATE TABLE acap_statement (
@@ -1819,18 +1895,6 @@ CREATE TABLE ProsecutionViolation (
     violation_id   integer NOT NULL REFERENCES Violation (violation_id) ON DELETE CASCADE,
     PRIMARY KEY (prosecution_id, violation_id)
 );
--- The last collection of control persons from the service (MimelioControlPersonBO).
-ALTER TABLE DataExchange ADD COLUMN IF NOT EXISTS control_person_task_id text;
-ALTER TABLE DataExchange ADD COLUMN IF NOT EXISTS control_person_data_hash text;
-ALTER TABLE DataExchange ADD COLUMN IF NOT EXISTS control_person_load_date timestamp;
-
--- ===== BOs: creditors' registry, contacts, debtors and their lists =====
--- A debtor whose case is closed (DeptorBO.Close, DeptorBO.GetOpened).
-ALTER TABLE Deptor ADD COLUMN closed boolean NOT NULL DEFAULT false;
--- A debtor's debt shown on the data mart for the bidding (DeptorDebtsBO.UpdateAtDMForBiddingByItemId).
-ALTER TABLE DeptorsDebt ADD COLUMN at_dm_for_bidding boolean NOT NULL DEFAULT false;
--- The key of a debtor's property row (DeptorsPropertyBO.GetByID/Delete).
-ALTER TABLE DeptorsProperty ADD COLUMN ID uuid PRIMARY KEY;
 
 -- ===== Reply periods of requests (GARTARO.PacketRequest.Data RequestSettingsDAO) ===============
 -- request_type holds OBVEVO.Domain.PacketRequest.RequestTypeEnum (as MailOut.type_request does).
@@ -1845,30 +1909,14 @@ CREATE TABLE PacketRequestSettings (
 CREATE FUNCTION iif(condition boolean, if_true anyelement, if_false anyelement) RETURNS anyelement
     LANGUAGE sql IMMUTABLE AS $$ SELECT CASE WHEN condition THEN if_true ELSE if_false END $$;
 
--- ===== BOs: workers =====
--- A worker's SNILS (032's WorkerDAO writes it beside WorkerBO's rows).
-ALTER TABLE Worker ADD COLUMN snils text;
-
-
 -- ===== Filters saved per user ======================================================
 -- The lists' filters a user saved (FilterStorageBO: GARTARO.Filters UserFilter, zipped).
 CREATE TABLE FilterStorage (
     user_id uuid PRIMARY KEY,
     filters bytea
 );
--- 032 GARTARO.Data.CS: the draft debtor of a procedure registration (RegisterTempDAO.CreateTempDebtor)
-ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_type integer;
--- and its director (CourtRecordWriter.InsertDebtor; DeptorDS, the debtor form)
-ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_lastname text;
-ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_firstname text;
-ALTER TABLE Deptor ADD COLUMN IF NOT EXISTS manager_middlename text;
--- The date the program closed a procedure (032's deleted-procedures list beside gartaro_procedure_switch_date)
-ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS gartaro_procedure_close_date timestamp;
--- Creditor meetings (OBVEVO.Model.Assembly, JsonDBFactory): a claim's change waiting for the
--- building creditors' meeting (has_update), a registry left out of the meeting's vote count
--- (to_calculation), and the claim and joint-vote ids that the creditor lists compare as ids.
-ALTER TABLE CreditorClaim ADD COLUMN IF NOT EXISTS has_update boolean;
-ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS to_calculation boolean;
+-- The claim and joint-vote ids that the creditor lists of the creditors' meetings compare as ids
+-- (OBVEVO.Model.Assembly, JsonDBFactory).
 ALTER TABLE CreditorClaim ALTER COLUMN claim_guid TYPE uuid USING claim_guid::uuid;
 ALTER TABLE CreditorClaim ALTER COLUMN votcommon_guid TYPE uuid USING votcommon_guid::uuid;
 
@@ -1880,13 +1928,6 @@ ALTER TABLE ItemList ALTER COLUMN category_id TYPE integer USING NULL,
     ALTER COLUMN bidding_stage_id TYPE integer USING NULL,
     ALTER COLUMN recepient_all TYPE boolean USING recepient_all::boolean,
     ALTER COLUMN recepient_pro TYPE boolean USING recepient_pro::boolean;
--- The reminder a procedure registration writes (032 MessageNotifier): its kind, due date and reference.
-ALTER TABLE Messages ADD COLUMN IF NOT EXISTS type smallint;
-ALTER TABLE Messages ADD COLUMN IF NOT EXISTS object_date timestamp;
-ALTER TABLE Messages ADD COLUMN IF NOT EXISTS reference_id text;
-
--- A loaded EFRSB message the data exchange has made its planning task from (ElrolorAppointmentsBO).
-ALTER TABLE ElrolorMessages ADD COLUMN IF NOT EXISTS is_processed boolean NOT NULL DEFAULT false;
 
 -- The registry's list of the major banks, kept by 032's MajorBankBO (MajorBankTableAdapter).
 CREATE TABLE MajorBank (
@@ -1923,10 +1964,6 @@ CREATE TABLE RegulationContact (
 -- CR.contact_id; C.name, C.shortname, C.inn, C.ogrn): the contacts, named as the contact book names them.
 CREATE VIEW Creditor AS
     SELECT contact_id, concat_ws(' ', lastname, firstname, middlename)::varchar(255) AS name, shortname, inn, ogrn FROM Contact;
--- The financial analysis conclusions of a procedure, one JSON text (032's FA Storage).
-ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS finanaliz_results text;
--- The list of documents attached to the manager's report (legal entities; JSON list written by its form, read by the report).
-ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS attached_report_docs text;
 -- Project groups and the users' roles in them (032 ProjectGroupDao, RoleDao, ProjectGroupUserRoleDao): a new group's
 -- id is read back with lastval(); the roles' ids are their access levels (096 CommandUserRole: 1 superuser ... 5 no access).
 CREATE TABLE ProjectGroup (
@@ -1944,9 +1981,6 @@ INSERT INTO Role (role_id, access_level, title) VALUES
     (1, 1, 'Суперпользователь'), (2, 2, 'Руководитель'), (3, 3, 'Сотрудник'), (4, 4, 'Гость'), (5, 5, 'Нет доступа');
 -- Whether a user is told of his tasks is a flag (032 UserDao, 004 UserDAO read it as one).
 ALTER TABLE UserList ALTER COLUMN notify_about_task TYPE boolean USING notify_about_task::boolean;
--- The courts' register revision and case-number prefix, kept on their Contact rows (032 CourtContactDao).
-ALTER TABLE Contact ADD COLUMN IF NOT EXISTS revision bigint;
-ALTER TABLE Contact ADD COLUMN IF NOT EXISTS number_prefix varchar(255);
 -- The journal's key, author, record and table columns carry the names the code's SQL writes (069 ActionLogDAO,
 -- 032 BankStatementDao and CreditorDataAccess).
 ALTER TABLE Logs RENAME COLUMN log_id TO logs_id;
@@ -1973,52 +2007,5 @@ CREATE TABLE MassRegister (
     item_id uuid
 );
 
--- An account category has its own name in the expense list (name_outcome), beside the income name.
-ALTER TABLE AccountCategory ADD COLUMN IF NOT EXISTS name_outcome text;
--- A procedure's deposit actions are finished, as the deposit form's check box sets it beside info_about_deposit.
-ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS is_deposit_actions_finished boolean;
 -- The manager's photo is stored as image bytes (JPEG), as the manager's form writes it and the main window reads it.
 ALTER TABLE Manager ALTER COLUMN foto_image TYPE bytea USING foto_image::bytea;
-
--- The previous repayment record a repayment follows (032 CreditorClaimHistoryMapper, BuildingMassRepaymentBO)
-ALTER TABLE CreditorClaimHistory ADD COLUMN IF NOT EXISTS prev_id uuid;
-
--- The procedure import (104 ImportProcedureController) links imported registry rows and pledges in order
--- (prev_id, next_id), sets the importing user as author of accounts and item groups, and gives a debtor's
--- account a new sync_id.
-ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS prev_id uuid;
-ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS next_id uuid;
-ALTER TABLE CreditorClaimPawn ADD COLUMN IF NOT EXISTS prev_id uuid;
-ALTER TABLE CreditorClaimPawn ADD COLUMN IF NOT EXISTS next_id uuid;
-ALTER TABLE Account ADD COLUMN IF NOT EXISTS author uuid;
-ALTER TABLE ItemGroup ADD COLUMN IF NOT EXISTS author uuid;
-ALTER TABLE DeptorAccount ADD COLUMN IF NOT EXISTS sync_id uuid;
-
--- Columns the code reads and writes under these names. The move of an estate sale into a deceased's-estate
--- procedure (004 MoveRItoUD) copies them server-side: outgoing mail's parent letter, contact and document texts and
--- delivery, reply and reminder dates (as 001's MailOut updates bind them), incoming mail's contact and document texts
--- and receive date, a registry creditor's bank personal account, a meeting's address and note, a representative's
--- default flag, a mail register's track number, the author of third-party property.
-ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS parent_id uuid;
-ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS contact_data text;
-ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS document_info text;
-ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS delivery_date timestamp;
-ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS reply_date timestamp;
-ALTER TABLE MailOut ADD COLUMN IF NOT EXISTS remember_date timestamp;
-ALTER TABLE MailIn ADD COLUMN IF NOT EXISTS contact_data text;
-ALTER TABLE MailIn ADD COLUMN IF NOT EXISTS document_info text;
-ALTER TABLE MailIn ADD COLUMN IF NOT EXISTS receive_date timestamp;
-ALTER TABLE CreditorRegistry ADD COLUMN IF NOT EXISTS creditor_bank_licschet text;
-ALTER TABLE Assembly ADD COLUMN IF NOT EXISTS assembly_address text;
-ALTER TABLE Assembly ADD COLUMN IF NOT EXISTS assembly_note text;
-ALTER TABLE AssemblyRepresentative ADD COLUMN IF NOT EXISTS is_default boolean;
-ALTER TABLE MailRegistry ADD COLUMN IF NOT EXISTS post_track_number text;
-ALTER TABLE DeptorsProperty ADD COLUMN IF NOT EXISTS author uuid;
--- The Kommersant notice of a procedure: its text and the date it was sent (107 PGKommersantMessagesDAO, 134 rsks bind).
-ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS submit_date timestamp;
-ALTER TABLE ManagerProcedure ADD COLUMN IF NOT EXISTS submit_message text;
--- The manager's account at the post's sending service (109 PacketRequestDAO reads them with every manager) and
--- the public offers he accepted, as the number 032's RegisterTempDAO writes beside the two flags.
-ALTER TABLE Manager ADD COLUMN IF NOT EXISTS rpss_api_id text;
-ALTER TABLE Manager ADD COLUMN IF NOT EXISTS rpss_api_token text;
-ALTER TABLE Manager ADD COLUMN IF NOT EXISTS is_accept_status smallint;
