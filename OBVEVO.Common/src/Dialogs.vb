@@ -9,7 +9,7 @@ Public Class FormCustomDialog
         FirstButton = 0
         SecondButton = 1
         Cancel = 2
-        ' The other names the forms use for the same answers.
+        ' The same answers under other names.
         Button1 = FirstButton
         Btn1 = FirstButton
         Result1 = FirstButton

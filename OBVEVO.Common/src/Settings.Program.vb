@@ -18,7 +18,7 @@ Partial Public Class Settings
         ManagerDeptor2 = 4
         ManagerSRO = 5
         ManagerDeptor2Short = 6
-        ' The names other forms use for the same choices.
+        ' The same choices under other names.
         PMO = Manager
         DOLZHNIK = Deptor
         PMODOLZHNIK = ManagerDeptor

@@ -4,7 +4,7 @@ Public Enum StartUpMode
     Manual = 1
     Automatic = 2
     Repair = 3
-    ' The names the other half of the program uses for the same modes.
+    ' The same modes under other names.
     FirstStartProgramNoRetry = NotDefined
     StartProgramNoRetry = Manual
     StartProgramAllowRetry = Automatic

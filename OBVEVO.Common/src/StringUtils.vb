@@ -11,7 +11,7 @@ Public Module StringUtils
     Public Enum AddressForm
         Full = 0
         [Short] = 1
-        ' The other names the callers use for the same two forms.
+        ' The same two forms under other names.
         [Long] = Full
         Полный = Full
         Почтовый = Full

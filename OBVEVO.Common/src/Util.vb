@@ -17,7 +17,7 @@ Public Module Util
     Public Enum DateFormat
         [Short] = 0
         [Long] = 1
-        ' The other names the forms use for the same two formats.
+        ' The same two formats under other names.
         ShortDate = [Short]
         Standard = [Short]
         Standart = [Short]
