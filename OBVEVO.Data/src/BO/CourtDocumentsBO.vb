@@ -5,7 +5,7 @@ Imports OBVEVO.Data.CourtDocumentsDSTableAdapters
 ''' <summary>
 ''' The court acts of the procedures (CourtDocuments): the acts loaded from the case file or
 ''' attached by the user, whose files lie in the file store (path relative to its root) or
-''' elsewhere (full path). Callers name it OBVEVO.Data.CourtDocumentsBO.
+''' elsewhere (full path).
 ''' </summary>
 Public NotInheritable Class CourtDocumentsBO
 
@@ -44,7 +44,7 @@ Public NotInheritable Class CourtDocumentsBO
         Return If(day Is Nothing, CType(Nothing, Date?), CDate(day))
     End Function
 
-    ''' <summary>An act as the forms and the data exchange take it.</summary>
+    ''' <summary>An act's row as a CourtDocInfo.</summary>
     Public Shared Function GetCourtDocInfo(ByVal row As CourtDocumentsDS.CourtDocumentsRow) As CourtDocInfo
         Dim value As Func(Of String, Object) = Function(c) If(row.Table.Columns.Contains(c) AndAlso Not row.IsNull(c), row(c), Nothing)
         Return New CourtDocInfo() With {

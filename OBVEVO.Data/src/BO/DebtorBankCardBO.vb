@@ -2,7 +2,7 @@ Imports OBVEVO.Data.DebtorBankCardDSTableAdapters
 
 Namespace BO
 
-    ''' <summary>The state of a debtor's bank card (DebtorBankCard.card_status), with the other names the callers use.</summary>
+    ''' <summary>The state of a debtor's bank card (DebtorBankCard.card_status), each under more than one name.</summary>
     Public Enum CardStatus As Byte
         Active = 0
         Closed = 1

@@ -8,7 +8,7 @@ Namespace BO
 
     ''' <summary>
     ''' The debtors (Deptor rows): reading, finding, naming, creating, saving, deleting, their
-    ''' category (a citizen, a developer …) and their data in the form the documents take it.
+    ''' category (a citizen, a developer …) and their data with the declined names.
     ''' </summary>
     Public NotInheritable Class DeptorBO
 
@@ -221,7 +221,7 @@ Namespace BO
             Return String.Format("Должник «{0}» уже существует{1}.", name, If(inns.Any(), " (ИНН " & String.Join(", ", inns) & ")", ""))
         End Function
 
-        ''' <summary>The debtor's data in the form the documents and web pages take it.</summary>
+        ''' <summary>The debtor's data with the declined names.</summary>
         Public Shared Function GetDebtorInfo(ByVal deptorId As Guid) As DebtorFullInfo
             Dim row As DeptorRow = GetById(deptorId).Deptor.FirstOrDefault()
             Return If(row Is Nothing, Nothing, GetDebtorInfo(row))
@@ -246,7 +246,7 @@ Namespace BO
             Return info
         End Function
 
-        ''' <summary>As GetDebtorInfo (the callers of the personal report take it so).</summary>
+        ''' <summary>The same as GetDebtorInfo.</summary>
         Public Shared Function GetDebtorInfo2(ByVal row As DeptorRow) As DebtorFullInfo
             Return GetDebtorInfo(row)
         End Function

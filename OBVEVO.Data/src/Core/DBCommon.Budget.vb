@@ -2,8 +2,8 @@
 Partial Module DBCommon
 
     ''' <summary>
-    ''' The budget line kinds the budget screens look up by name. The return of debtors' money is
-    ''' named three ways by the callers; the number 30 is the one the name _30_Debitorka gives.
+    ''' The budget line kinds looked up by name: 30 is the return of debtors' money, under three
+    ''' names.
     ''' </summary>
     Public Enum BudgetItemType
         Возврат_от_дебитора = 30
