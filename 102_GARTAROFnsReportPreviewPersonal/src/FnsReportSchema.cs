@@ -273,25 +273,21 @@ namespace GARTARO.FnsReportPreviewPersonal {
     }
     [XmlType(AnonymousType = true)]
     public enum ФайлДокументОтчетАУСвОписИмущВидИмущ {
-        // No caller sets a value; the serializer needs one member.
         [XmlEnum("1")]
         Item1,
     }
     [XmlType(AnonymousType = true)]
     public enum ФайлДокументОтчетАУСвОписИмущПрЗалог {
-        // No caller sets a value; the serializer needs one member.
         [XmlEnum("1")]
         Item1,
     }
     [XmlType(AnonymousType = true)]
     public enum ФайлДокументОтчетАУСвСуммОбязОчерУпл {
-        // No caller sets a value; the serializer needs one member.
         [XmlEnum("1")]
         Item1,
     }
     [XmlType(AnonymousType = true)]
     public enum ФайлДокументОтчетАУСвВзысЗадолРезРасИскЗв {
-        // No caller sets a value; the serializer needs one member.
         [XmlEnum("1")]
         Item1,
     }

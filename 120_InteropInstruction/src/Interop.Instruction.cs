@@ -205,7 +205,7 @@ namespace Interop.Instruction
         МассаВсе = 137,
         ПЛАН_РЕСТРУКТУРИЗАЦИИ = 138,
         ЭтапProcessWork = 139,
-        // Other names of pages above.
+        // The same pages under other names.
         Instruction_49 = FormDataAboutMessageEfrsb,
         Instruction_ExportImportProcedure = ExportImportProcedure,
         MaintenanceDatabase = Maintenance,

@@ -2,7 +2,7 @@ namespace GARTARO.WebView2Adapter
 {
     /// <summary>
     /// Код ошибки загрузки страницы: the numbers of Microsoft.Web.WebView2.Core.CoreWebView2WebErrorStatus,
-    /// so NavigationCompletedEventArgs converts by number; the Web* and OK names are the other names the callers use.
+    /// so NavigationCompletedEventArgs converts by number; the Web* names are the same states under other names.
     /// </summary>
     public enum WebView2WebErrorStatus
     {

@@ -1,5 +1,5 @@
-// The data contracts of the CaseBook web service (an outside server with a sign-in): the members the
-// proxy (CaseBook/) and its callers use; a contract no caller looks into is empty.
+// The data contracts of the CaseBook web service (an outside server with a sign-in) that the proxy
+// (CaseBook/) sends and receives.
 namespace OBVEVO.CaseBook.CaseBook {
     [System.Runtime.Serialization.DataContractAttribute(Namespace="")] public partial class AccountingInfo { }
     [System.Runtime.Serialization.DataContractAttribute(Namespace="")] public partial class AccountingInfoRequest { }

@@ -263,7 +263,7 @@ namespace OBVEVO.Reports.CS.ReportLib
             ColumnWidth = 0;
         }
 
-        /// <summary>The arguments after the font may be left out (VB callers name contentAligment and addSpace).</summary>
+        /// <summary>The arguments after the font may be left out.</summary>
         public CellRow(string text, Font font, int bold = 0, int italic = 0, ContentAlignment contentAligment = ContentAlignment.TopLeft, bool drawingAllLines = true, bool mergeColumn = false, int mergeRow = 0, float cellWidth = 0, Office.CellRowMergeType mergeType = Office.CellRowMergeType.None, bool addSpace = false)
         {
             TextItem = text;
