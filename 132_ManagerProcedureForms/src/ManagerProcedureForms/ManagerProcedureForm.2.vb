@@ -195,7 +195,7 @@ Partial Public Class ManagerProcedureForm
 #Region " Access Functions "
 
     Public Sub New(ByVal sonDoc As Guid, Optional ByVal tSpouseFolder As SettingFlagsState = Nothing)
-        ' Runs the other half's constructor first (it runs the parameterless one and sets that half's ids), so the designer controls, the toolbar image
+        ' Runs the FormSettingFlagsState constructor first (it runs the parameterless one and sets _procedureId, _procedureState and _projectGroup), so the designer controls, the toolbar image
         ' list and the analytics call are all in place before the case is loaded.
         Me.New(sonDoc, CType(Nothing, FormSettingFlagsState))
 
