@@ -2,10 +2,10 @@ Imports OBVEVO.Data
 Imports OBVEVO.Data.BO
 
 ''' <summary>
-''' The creditors' registry and the debtor's lists through the BOs of part B, against a database made
+''' The creditors' registry and the debtor's lists through their BOs, against a database made
 ''' from the schema.
 ''' </summary>
-Public Class PartBTests
+Public Class CreditorRegistryAndDebtorListsTests
     Implements IDisposable
 
     Private ReadOnly _database As New SchemaDatabase()

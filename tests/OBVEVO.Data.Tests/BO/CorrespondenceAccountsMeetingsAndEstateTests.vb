@@ -9,7 +9,7 @@ Imports OBVEVO.Data.BO.Mail
 ''' The BOs of correspondence, accounts, meetings, estate and documents on a database made from
 ''' the schema.
 ''' </summary>
-Public Class PartCTests
+Public Class CorrespondenceAccountsMeetingsAndEstateTests
     Implements IDisposable
 
     Private ReadOnly _database As New SchemaDatabase()

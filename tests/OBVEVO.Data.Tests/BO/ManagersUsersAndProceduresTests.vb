@@ -9,10 +9,10 @@ Imports OBVEVO.Domain.Logs
 ''' The BOs of the managers, users, procedures and the file store on a database made from the
 ''' schema, with the file store in a folder of its own.
 ''' </summary>
-Public Class PartATests
+Public Class ManagersUsersAndProceduresTests
     Implements IDisposable
 
-    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "ama-bo-a-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "ama-bo-procedures-" & Guid.NewGuid().ToString("N"))
     ' The file store root comes from the program's settings file (FMPATH).
     Private ReadOnly _database As New SchemaDatabase("<FMPATH>" & Path.Combine(_folder, "fm") & "</FMPATH>")
 
