@@ -241,7 +241,7 @@ Partial Public Class ItemEditForm
             row.recepient_all = exposure.Круг_лиц_с_доступом.ToAll
             row.recepient_pro = exposure.Круг_лиц_с_доступом.ToSelectedPro
             row.recepient_pro_json = serializer.Serialize(exposure.Круг_лиц_с_доступом.SelectedPro)
-            Dim regionCode As Short = SelectedRegionCode()
+            Dim regionCode As Short = GetRegionCode(Convert.ToString(cmbRegion.SelectedItem))
             If regionCode >= 0 Then
                 row.region_code = regionCode.ToString()
             Else

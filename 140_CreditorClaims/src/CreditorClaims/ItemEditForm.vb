@@ -367,11 +367,6 @@ Partial Public Class ItemEditForm
         Return -1
     End Function
 
-    ''' <summary>The code of the region chosen in cmbRegion, whose items are RegionInfo named as SelectRegion matches them; -1 for none.</summary>
-    Private Function SelectedRegionCode() As Short
-        Return GetRegionCode(Convert.ToString(cmbRegion.SelectedItem))
-    End Function
-
     Private Sub PrepareNewItem()
         Text = "Параметры объекта — Новый объект"
 
