@@ -161,7 +161,7 @@ CREATE TABLE UserList (
     fullname text,
     login text,
     manager_id uuid,
-    notify_about_task text,
+    notify_about_task boolean,
     open_create_form_claim_cur boolean,
     password text,
     position text,
@@ -494,7 +494,7 @@ CREATE TABLE CreditorClaim (
     claim text,
     claim_date timestamp,
     claim_group_id uuid,
-    claim_guid text,
+    claim_guid uuid,
     claim_is_note_vote boolean DEFAULT false,
     claim_kdl_id uuid,
     claim_no integer,
@@ -546,7 +546,7 @@ CREATE TABLE CreditorClaim (
     stated_claim_amount numeric,
     status integer,
     transaction_id uuid,
-    votcommon_guid text,
+    votcommon_guid uuid,
     -- A claim's change waiting for the building creditors' meeting (OBVEVO.Model.Assembly, JsonDBFactory).
     has_update boolean,
     PRIMARY KEY (claim_id)
@@ -663,7 +663,8 @@ CREATE TABLE Manager (
     fax text,
     filestorage text,
     firstname text,
-    foto_image text,
+    -- The manager's photo, image bytes (JPEG).
+    foto_image bytea,
     galtenor_domain text,
     galtenor_email text,
     galtenor_password text,
@@ -947,19 +948,20 @@ CREATE TABLE CourtDocuments (
     is_claims_saved boolean,
     PRIMARY KEY (id)
 );
+-- A generated document keeps its file's bytes (compressed when zipped_data).
 CREATE TABLE DocumentArchive (
     action_id uuid,
     d_name text,
     date_created timestamp,
-    document text,
+    document bytea,
     document_id uuid,
     document_name text,
     id uuid NOT NULL,
-    last_updated text,
+    last_updated timestamp,
     manproc_id uuid,
     row_id uuid,
     type smallint,
-    zipped_data text,
+    zipped_data boolean,
     -- The content of the generation a generated document came from.
     generation_data bytea,
     PRIMARY KEY (id)
@@ -1230,8 +1232,9 @@ CREATE TABLE ItemList (
     at_dm_for_bidding boolean,
     author uuid,
     bank uuid,
-    bidding_stage_id uuid,
-    category_id uuid,
+    -- The stage of bidding and the category are numbers (GARTARO.Domain BiddingItemStages, BiddingItemCategories).
+    bidding_stage_id integer,
+    category_id integer,
     claim_id uuid,
     comment text,
     data_state_id uuid,
@@ -1248,8 +1251,8 @@ CREATE TABLE ItemList (
     owned_by_reason text,
     quantity double precision,
     reason_for_exclusion text,
-    recepient_all text,
-    recepient_pro text,
+    recepient_all boolean,
+    recepient_pro boolean,
     recepient_pro_json text,
     region_code text,
     registry_id uuid,
@@ -1399,7 +1402,8 @@ CREATE TABLE MailOut (
 );
 CREATE TABLE MailRegistry (
     mail_count integer,
-    mail_type text,
+    -- The kind of shipment: the number of its category (simple, ordered, first-class letter, simple or ordered parcel).
+    mail_type smallint,
     manproc_id uuid,
     no_return integer,
     notes text,
@@ -1442,10 +1446,10 @@ CREATE TABLE Logs (
     description text,
     manproc_id uuid,
     name_section text,
-    log_id uuid PRIMARY KEY,
-    user_id uuid,
-    table_name text,
-    record_id uuid,
+    logs_id uuid PRIMARY KEY,
+    author uuid,
+    name_table text,
+    id_record uuid,
     document_id uuid,
     file_path text
 );
@@ -1595,7 +1599,6 @@ CREATE TABLE Suggestion (
     id_suggestion uuid PRIMARY KEY,
     suggestion_text text
 );
-
 
 -- ===== DBCommon reference tables: ItemGroup (DBCommon.SystemItemGroups, SystemPersonalItemGroups) =====
 -- The system groups of the estate; 00000016-0000001D are also the citizen's property groups.
@@ -1791,10 +1794,6 @@ CREATE TABLE ProcedureLink (
 );
 
 -- ===== BOs: documents ===================================================================
--- A generated document keeps its file's bytes (compressed when zipped_data).
-ALTER TABLE DocumentArchive ALTER COLUMN document TYPE bytea USING NULL;
-ALTER TABLE DocumentArchive ALTER COLUMN zipped_data TYPE boolean USING NULL;
-ALTER TABLE DocumentArchive ALTER COLUMN last_updated TYPE timestamp USING NULL;
 -- The parameters of a document template (the parameters themselves stand in Params).
 CREATE TABLE DocumentParams (
     document_id uuid NOT NULL,
@@ -1833,8 +1832,6 @@ CREATE TABLE acap_statement (
     datetime_created         timestamp,
     claim_sum                numeric(19,4) NOT NULL DEFAULT 0
 );
-
-
 
 -- ===== Subsidiary liability (GARTARO.Subsidiary.Data: control persons, violations, prosecutions) ===
 -- A control person is a Contact in a procedure. Inserts leave control_person_id and violation_id
@@ -1917,19 +1914,6 @@ CREATE TABLE FilterStorage (
     user_id uuid PRIMARY KEY,
     filters bytea
 );
--- The claim and joint-vote ids that the creditor lists of the creditors' meetings compare as ids
--- (OBVEVO.Model.Assembly, JsonDBFactory).
-ALTER TABLE CreditorClaim ALTER COLUMN claim_guid TYPE uuid USING claim_guid::uuid;
-ALTER TABLE CreditorClaim ALTER COLUMN votcommon_guid TYPE uuid USING votcommon_guid::uuid;
-
-
--- An estate item's category and stage of bidding are numbers (GARTARO.Domain BiddingItemCategories,
--- BiddingItemStages) and to whom the data mart shows it are flags, as the exposure
--- (ProcedureExposureSource), the item form and the data-mart sender read them.
-ALTER TABLE ItemList ALTER COLUMN category_id TYPE integer USING NULL,
-    ALTER COLUMN bidding_stage_id TYPE integer USING NULL,
-    ALTER COLUMN recepient_all TYPE boolean USING recepient_all::boolean,
-    ALTER COLUMN recepient_pro TYPE boolean USING recepient_pro::boolean;
 
 -- The registry's list of the major banks, kept by 032's MajorBankBO (MajorBankTableAdapter).
 CREATE TABLE MajorBank (
@@ -1981,22 +1965,10 @@ CREATE TABLE Role (
 );
 INSERT INTO Role (role_id, access_level, title) VALUES
     (1, 1, 'Суперпользователь'), (2, 2, 'Руководитель'), (3, 3, 'Сотрудник'), (4, 4, 'Гость'), (5, 5, 'Нет доступа');
--- Whether a user is told of his tasks is a flag (032 UserDao, 004 UserDAO read it as one).
-ALTER TABLE UserList ALTER COLUMN notify_about_task TYPE boolean USING notify_about_task::boolean;
--- The journal's key, author, record and table columns carry the names the code's SQL writes (069 ActionLogDAO,
--- 032 BankStatementDao and CreditorDataAccess).
-ALTER TABLE Logs RENAME COLUMN log_id TO logs_id;
-ALTER TABLE Logs RENAME COLUMN user_id TO author;
-ALTER TABLE Logs RENAME COLUMN table_name TO name_table;
-ALTER TABLE Logs RENAME COLUMN record_id TO id_record;
 -- The work group every procedure and user starts in (ProjectGroupController's group 1; a new user's initial
 -- roles are an employee's in it, no access elsewhere).
 INSERT INTO ProjectGroup (project_group_id, title) VALUES (1, 'Общая рабочая группа');
 SELECT setval(pg_get_serial_sequence('projectgroup', 'project_group_id'), 1);
-
--- A mail register's kind of shipment is the number of its category (simple, ordered, first-class
--- letter, simple or ordered parcel), as the register forms write and read it.
-ALTER TABLE MailRegistry ALTER COLUMN mail_type TYPE smallint USING NULLIF(mail_type, '')::smallint;
 
 -- The mass register's rows (032 MassiveRegisterDAO/BO): an item of a procedure with its date and appointment;
 -- the type is written empty.
@@ -2009,5 +1981,3 @@ CREATE TABLE MassRegister (
     item_id uuid
 );
 
--- The manager's photo is stored as image bytes (JPEG), as the manager's form writes it and the main window reads it.
-ALTER TABLE Manager ALTER COLUMN foto_image TYPE bytea USING foto_image::bytea;
