@@ -64,4 +64,26 @@ public class DebtorAccountPurposeTests : IClassFixture<SchemaDatabase>
             }
         }
     }
+
+    [Fact]
+    public void A_new_account_dialog_starts_from_an_open_account_of_the_purpose_it_was_given()
+    {
+        using (var conn = _db.Open())
+        {
+            DB.g_Connection = conn;
+            try
+            {
+                // As the account-group page and the mass payment do: a detached row of the debtor's accounts, its purpose set.
+                var row = (DeptorAccountDS.DeptorAccountRow)DeptorAccountBO.GetByDeptorId(Guid.NewGuid()).DeptorAccount.NewRow();
+                row.account_type = (int)DBCommon.AccountTypeEnum.Pledge;
+                var account = GARTARO.Data.CS.Debtor.Model.DebtorAccountHelper.GetDebtorBankAccount(row);
+                Assert.Equal("Открыт", account.BankAccountStatus);
+                Assert.Equal(((int)DBCommon.AccountTypeEnum.Pledge).ToString(), account.BankAccountPurpose);
+            }
+            finally
+            {
+                DB.g_Connection = null;
+            }
+        }
+    }
 }

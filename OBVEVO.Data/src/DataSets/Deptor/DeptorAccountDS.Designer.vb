@@ -575,6 +575,8 @@ Partial Public Class DeptorAccountDS
             Me.Columns.Add(Me.columnaccount_is_main)
             Me.columnsync_id = New System.Data.DataColumn("sync_id", GetType(System.Guid), Nothing, System.Data.MappingType.Element)
             Me.Columns.Add(Me.columnsync_id)
+            Me.columnis_blocked.DefaultValue = false
+            Me.columnis_close.DefaultValue = false
         End Sub
         
         Public Function NewDeptorAccountRow() As DeptorAccountRow
@@ -648,6 +650,7 @@ Partial Public Class DeptorAccountDS
         
         Public Property account() As String
             Get
+                If Me.IsNull(Me.tableDeptorAccount.accountColumn) Then Return String.Empty
                 Try 
                     Return CType(Me(Me.tableDeptorAccount.accountColumn),String)
                 Catch e As System.InvalidCastException
@@ -674,6 +677,7 @@ Partial Public Class DeptorAccountDS
         
         Public Property account_form() As String
             Get
+                If Me.IsNull(Me.tableDeptorAccount.account_formColumn) Then Return String.Empty
                 Try 
                     Return CType(Me(Me.tableDeptorAccount.account_formColumn),String)
                 Catch e As System.InvalidCastException
@@ -752,6 +756,7 @@ Partial Public Class DeptorAccountDS
         
         Public Property bank_fullname() As String
             Get
+                If Me.IsNull(Me.tableDeptorAccount.bank_fullnameColumn) Then Return String.Empty
                 Try 
                     Return CType(Me(Me.tableDeptorAccount.bank_fullnameColumn),String)
                 Catch e As System.InvalidCastException
