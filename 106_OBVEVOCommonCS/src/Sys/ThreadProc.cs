@@ -30,6 +30,7 @@ namespace OBVEVO.Common.CS.Sys
         {
             _ThreadException = null;
             this.ThreadCanceled = false;
+            ProcArgs.State = State.StartProcess;
             CurrentThread.Start();
             // This reads an exception right after the thread starts, so it only sees errors
             // recorded by that moment.
@@ -37,7 +38,6 @@ namespace OBVEVO.Common.CS.Sys
                 log.Error(ThreadException.Message, ThreadException);
             if (this.ThreadCanceled && this.CancelThread != null)
                 CancelThread.Start();
-            ProcArgs.State = State.StartProcess;
         }
 
         public virtual void Cancel(System.Windows.Forms.Form form)
