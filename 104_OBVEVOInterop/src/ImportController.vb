@@ -74,8 +74,8 @@ Namespace OBVEVO.Interop
                     LogWriter.WriteLogText("Импорт данных инвентаризации не возможен.")
                     m_DocParser.DocReader.Close()
                 Else
-                    MyBase.CurrentThread.Start()
                     MyBase.ProcArgs.State = Sys.State.StartProcess
+                    MyBase.CurrentThread.Start()
                 End If
 
             Catch ex As System.IO.FileLoadException
