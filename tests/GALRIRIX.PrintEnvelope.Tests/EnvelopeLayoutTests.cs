@@ -5,6 +5,10 @@ using System.Text.RegularExpressions;
 using System.IO;
 using Xunit;
 
+// Started side by side, these classes crash Mono's test host now and then (a native fault as their first
+// methods start); the program prints envelopes on one thread: one test at a time.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace GALRIRIX.PrintEnvelope.Tests
 {
     /// <summary>
