@@ -97,7 +97,7 @@ function assemblyStart() {
     button('documents', 'Уведомления пакетом', function () { ext.GenerateNotifyPackage(JSON.stringify(participants()), el('package').checked); });
     button('documents', 'Уведомления в PDF', function () {
         var folder = el('folder').value;
-        if (!ext.ValidatePath(folder)) { ext.AskAndCreateDirectory(folder); }
+        if (!ext.ValidatePath(folder) && String(ext.AskAndCreateDirectory(folder)) !== 'True') { return; }
         ext.SaveNotificationAsPDF(JSON.stringify(participants()), el('package').checked, JSON.stringify({ путьДоФХ: folder,
             открытьПапкуПослеСохранения: true, генерироватьПакетно: el('package').checked, сохранитьКакАрхив: !!certificate, сертификат: certificate }));
     });
