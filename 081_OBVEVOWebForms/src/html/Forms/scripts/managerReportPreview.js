@@ -100,14 +100,16 @@ function previewStart() {
     });
     button('folderButtons', 'Открыть папку', function () { ext.OpenFolder(el('folder').value); });
     button('buttons', 'Обновить', loadReport);
+    // Both forms answer the report's making later, by the id the call gives (an empty answer, or "error").
+    var made = function (id) { answer(id, function (text) { say('answer', text); }); };
     // The personal preview's Word report takes the storage it is made in (an AMAFileStorage name, its temporary report
     // store by default) where the other takes the folder.
-    button('buttons', 'В Word', function () { say('answer', ext.PrintReport(reportHtml(), el('sign').checked, personal ? 'TempReportStore' : folder(), true)); });
-    button('buttons', 'В PDF', function () { say('answer', ext.PrintReportInPDF(reportHtml(), el('sign').checked, folder(), true)); });
+    button('buttons', 'В Word', function () { made(ext.PrintReport(reportHtml(), el('sign').checked, personal ? 'TempReportStore' : folder(), true)); });
+    button('buttons', 'В PDF', function () { made(ext.PrintReportInPDF(reportHtml(), el('sign').checked, folder(), true)); });
     // The personal preview makes the report's document itself, for its recipients (the list as the report's recipient
     // line reads it, RecipientsModel JSON) and outgoing number.
     button('buttons', 'Редактировать', function () {
-        say('answer', personal ? ext.EditReport(JSON.stringify(recipients.list), el('sign').checked, el('mailOut').value) : ext.EditReport(reportHtml(), el('sign').checked));
+        made(personal ? ext.EditReport(JSON.stringify(recipients.list), el('sign').checked, el('mailOut').value) : ext.EditReport(reportHtml(), el('sign').checked));
     });
     button('buttons', 'В исходящие', function () { say('answer', ext.AddMailOut(JSON.stringify(recipients.list), el('mailOut').value)); });
     if (personal) {
