@@ -71,13 +71,13 @@ function previewStart() {
         'OpenManagerProcedurePropsManagerTeamTab', 'OpenManagerProcedurePropsAppealsTab', 'OpenManagerProcedurePropsMeasureTab',
         'OpenManagerProcedurePropsRegistrySummary', 'OpenManagerProcedurePropsMemoTab', 'EditFAResults',
         'OperCreditorRegistryDataAboutTK', 'OpenDebtorProps', 'OpenDateReport', 'OpenDebtorPropsAccountsTab', 'OpenDebtorPropsPhysicalTab',
-        'OpenDebtorBankCards', 'OpenManagerReportAttachedDocsForm', 'OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor',
+        'OpenDebtorBankCards', 'OpenManagerReportAttachedDocsForm',
         'OpenFormInfoAboutFADebtorPhysical', 'OpenSubsidiaryForm', 'OpenDebtorWorkersProps', 'OpenReportSettings'], reload);
     if (personal) { actions('dialogs', ['OpenFormRestructuringPlanInfo', 'PrepareDocumentsForMyArbitr', 'OpenDocSignForm'], reload); }
     actions('sections', ['OpenAccountingSummarySection', 'OpenCreditorRegistrySection', 'OpenBankruptEstateSection',
         'OpenBankruptEstatePersonalSection', 'OpenCurrentClaimsSection', 'OpenCreditorMeetingSection', 'OpenDebtorDebtsSection',
         'OpenActionsSection', 'OpenMailsSection']);
-    if (!personal) { actions('dialogs', ['OpenSuggestionVUForm'], reload); }
+    if (!personal) { actions('dialogs', ['OpenInfoAboutTheAnalysisOfTheFinancialStatusOfDebtor', 'OpenSuggestionVUForm'], reload); }
     if (personal && ext.GetOpenMassReportVisibility()) { actions('sections', ['OpenMassReportForm'], reload); }
     // The procedure's parties and creditors (the recipients' model, as the recipients page has it), one added per click.
     button('recipientButtons', 'Выбрать получателей', function () {
