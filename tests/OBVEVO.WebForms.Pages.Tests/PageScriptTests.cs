@@ -327,4 +327,23 @@ public class PageScriptTests : IDisposable
         DB.g_Connection = null;
         _db.Dispose();
     }
+
+    /// <summary>
+    /// A new premise (its fields empty): the area and the cost typed with a decimal comma, as typed in Russian, reach the
+    /// form as those numbers.
+    /// </summary>
+    [Fact]
+    public void A_new_premise_takes_its_area_and_cost_typed_with_a_decimal_comma()
+    {
+        using (var form = new GARTARO.Data.CS.BuildingDeveloper.Premise.FormPremiseProps())
+        using (var page = new PageScript(Page(PathHelper.PremiseProps), form))
+        {
+            page.Fill("area", "54,3");
+            page.Fill("contractCost", "1500,50");
+            page.Press("ОК");
+
+            Assert.Equal(54.3f, form.PremiseFormInfo.Area);
+            Assert.Equal(1500.50m, form.PremiseFormInfo.ContractCost);
+        }
+    }
 }

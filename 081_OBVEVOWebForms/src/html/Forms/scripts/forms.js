@@ -85,11 +85,12 @@ function field(box, obj, key) {
         input.onclick = function () { obj[key] = input.checked; };
     } else {
         input.value = value === null || value === undefined ? '' : value;
-        // A number field takes a decimal comma as typed in Russian (1500,5), which the bridges' serializers would not read.
+        // A number field takes a decimal comma as typed in Russian (1500,5), which the bridges' serializers would not read;
+        // so does an empty one (null) typed with a decimal comma.
         input.onchange = function () {
             var number = input.value.replace(',', '.');
             if (input.value === '' && value === null) { obj[key] = null; }
-            else { obj[key] = typeof value === 'number' && input.value !== '' && !isNaN(number) ? Number(number) : input.value; }
+            else { obj[key] = (typeof value === 'number' || value === null && number !== input.value) && input.value !== '' && !isNaN(number) ? Number(number) : input.value; }
         };
     }
     label.appendChild(document.createTextNode(key + ' '));
