@@ -165,7 +165,7 @@ public class PageScriptTests : IDisposable
 
     /// <summary>
     /// A new outcome: its sum typed, its account, kind, debtor's bank account and payee chosen from the form's lists: the
-    /// transaction is saved on them.
+    /// transaction is saved on them (in the program's Russian culture, as its start sets it, which reads the page's dd.MM.yyyy date).
     /// </summary>
     [Fact]
     public void A_new_outcome_is_saved_with_the_sum_typed_and_the_items_chosen()
@@ -193,7 +193,10 @@ public class PageScriptTests : IDisposable
             page.Choose("type", "Почтовые расходы");
             page.Choose("bankAccount", "40702810000000000001");
             page.Choose("recipient", "ООО Почта");
-            page.Press("Сохранить");
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("ru-RU");
+            try { page.Press("Сохранить"); }
+            finally { Thread.CurrentThread.CurrentCulture = culture; }
 
             Assert.Empty(page.Boxes);
             Assert.Equal(-250m, Scalar($"SELECT amount FROM AccountTransaction WHERE account_id = '{accountId}' AND category = 'Почтовые расходы' " +
