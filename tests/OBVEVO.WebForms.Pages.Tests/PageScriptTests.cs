@@ -165,7 +165,7 @@ public class PageScriptTests : IDisposable
 
     /// <summary>
     /// A new outcome: its sum typed, its account, kind, debtor's bank account and payee chosen from the form's lists: the
-    /// transaction is saved on them.
+    /// transaction is saved on them (in the program's Russian culture, as its start sets it, which reads the page's dd.MM.yyyy date).
     /// </summary>
     [Fact]
     public void A_new_outcome_is_saved_with_the_sum_typed_and_the_items_chosen()
@@ -193,7 +193,10 @@ public class PageScriptTests : IDisposable
             page.Choose("type", "Почтовые расходы");
             page.Choose("bankAccount", "40702810000000000001");
             page.Choose("recipient", "ООО Почта");
-            page.Press("Сохранить");
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("ru-RU");
+            try { page.Press("Сохранить"); }
+            finally { Thread.CurrentThread.CurrentCulture = culture; }
 
             Assert.Empty(page.Boxes);
             Assert.Equal(-250m, Scalar($"SELECT amount FROM AccountTransaction WHERE account_id = '{accountId}' AND category = 'Почтовые расходы' " +
@@ -326,5 +329,24 @@ public class PageScriptTests : IDisposable
         DB.g_Connection?.Dispose();
         DB.g_Connection = null;
         _db.Dispose();
+    }
+
+    /// <summary>
+    /// A new premise (its fields empty): the area and the cost typed with a decimal comma, as typed in Russian, reach the
+    /// form as those numbers.
+    /// </summary>
+    [Fact]
+    public void A_new_premise_takes_its_area_and_cost_typed_with_a_decimal_comma()
+    {
+        using (var form = new GARTARO.Data.CS.BuildingDeveloper.Premise.FormPremiseProps())
+        using (var page = new PageScript(Page(PathHelper.PremiseProps), form))
+        {
+            page.Fill("area", "54,3");
+            page.Fill("contractCost", "1500,50");
+            page.Press("ОК");
+
+            Assert.Equal(54.3f, form.PremiseFormInfo.Area);
+            Assert.Equal(1500.50m, form.PremiseFormInfo.ContractCost);
+        }
     }
 }
