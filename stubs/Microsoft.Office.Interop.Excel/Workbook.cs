@@ -201,15 +201,16 @@ namespace Microsoft.Office.Interop.Excel
             var parts = text.Split(':');
             var a = Address(parts[0]);
             var b = parts.Length > 1 ? Address(parts[1]) : a;
-            return new RangeImpl(sheet, a.Row, a.Column, b.Row, b.Column);
+            // A column name alone ("A", "A:C") stands for the whole column.
+            return new RangeImpl(sheet, a.Row == 0 ? 1 : a.Row, a.Column, b.Row == 0 ? 1048576 : b.Row, b.Column);
         }
 
         private static (int Row, int Column) Address(string address)
         {
-            var match = Regex.Match(address.Trim(), "^([A-Za-z]+)([0-9]+)$");
+            var match = Regex.Match(address.Trim(), "^([A-Za-z]+)([0-9]*)$");
             if (!match.Success) throw new COMException("Bad cell reference: " + address);
             int column = match.Groups[1].Value.ToUpperInvariant().Aggregate(0, (n, c) => n * 26 + c - 'A' + 1);
-            return (int.Parse(match.Groups[2].Value), column);
+            return (match.Groups[2].Length == 0 ? 0 : int.Parse(match.Groups[2].Value), column);
         }
 
         internal static string ColumnName(int column)
