@@ -26,6 +26,8 @@ function loadMeetings() {
 function participants() {
     var today = JSON.stringify(new Date());
     if (meetingKind === 'worker') { return parse(ext.GetWorkersForNotification(today)) || []; }
+    // A building participants' meeting notifies the creditors of its building (an empty id: none chosen).
+    if (meetingKind === 'developer') { return parse(ext.GetBuilderCreditorsForNotification(String((meeting && meeting.объектСтроительства || {}).building_id || ''), today)) || []; }
     return parse(ext.GetCreditorsForNotification(today)) || [];
 }
 
@@ -54,6 +56,12 @@ function assemblyStart() {
         var day = prompt('Дата и время собрания (ГГГГ/ММ/ДД ЧЧ:ММ)', '');
         // A new meeting's agenda starts empty (CreateNewAssembly reads its main questions).
         if (day) { fresh = { датаСобрания: day, вопросы: { основныеВопросы: [], дополнительныеВопросы: [], заявки: [] } }; addresses(fresh, day, false); }
+        // A building participants' meeting is held on one of the procedure's buildings, which the meeting keeps under its own names.
+        if (day && meetingKind === 'developer') {
+            choice('address', 'Объект строительства', parse(ext.GetListBuildersObjects()), fresh, 'объектСтроительства', 'building_name', null, function (b) {
+                fresh.объектСтроительства = b && { building_id: b.building_id, наименованиеОбъекта: b.building_name, адресОбъекта: b.building_address };
+            });
+        }
     });
     button('meetingButtons', 'Создать', function () {
         if (!fresh) { return; }
