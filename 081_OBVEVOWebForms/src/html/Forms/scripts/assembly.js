@@ -1,7 +1,7 @@
 // Shared by the four meeting pages of Assembly/ (132/140 AssemblyContentView; the section picks the page and the
 // meeting kind: index.basic creditors, index.comm committee, index.worker workers, index.developer building
 // creditors). The meetings of the procedure, the chosen meeting edited and saved, its participants, representatives,
-// agenda and documents (notices, bulletins, vote list, envelopes, PDF), the EFRSB messages and the data mart copy.
+// agenda and documents (notices, bulletins, vote list, envelopes, PDF), the EFRSB messages and the committee's data mart copy.
 var meeting = null, meetings = [];
 
 function say(value) {
@@ -130,8 +130,8 @@ function assemblyStart() {
     button('efrsb', 'Сообщение о собрании', function () { sent(ext.ElrolorSendAboutAssembly(JSON.stringify(meeting || {}))); });
     button('efrsb', 'Сообщение о результатах', function () { sent(ext.ElrolorSendAboutResults(JSON.stringify(meeting || {}))); });
     button('efrsb', 'Коммерсантъ', function () { ext.OpenRequestContractKommersant(); });
-    // CheckDatamartConnection answers the text "True" or "False".
-    if (!ext.GetIsLocalDB() && String(ext.CheckDatamartConnection()) === 'True') {
+    // The committee's meetings alone go to the data mart; CheckDatamartConnection answers the text "True" or "False".
+    if (meetingKind === 'comm' && !ext.GetIsLocalDB() && String(ext.CheckDatamartConnection()) === 'True') {
         // The site's id of the meeting is kept in it (idСобранияНаВитрине); the removal takes that id alone.
         button('efrsb', 'На сайт', function () {
             var answer = parse(ext.CreateNewAssemblyOnDatamart(JSON.stringify(meeting || {}))) || {};
