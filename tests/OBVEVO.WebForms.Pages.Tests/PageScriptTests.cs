@@ -320,6 +320,38 @@ public class PageScriptTests : IDisposable
         public new string CheckDatamartConnection() => "False";
     }
 
+    /// <summary>
+    /// The EFRSB message of a procedure with none saved (032 FormFedresursMessagePrepare with 132's PrepareBridge): the page
+    /// opens on the message made from the parts the form hands over; the text the manager types stays through a part
+    /// dialog's answer (window.externalObj.success, then the page's reload) and «Опубликовать» hands the form that text.
+    /// </summary>
+    [Fact]
+    public void The_efrsb_message_is_made_from_the_parts_and_the_typed_text_is_published()
+    {
+        Guid debtorId = Guid.NewGuid(), manProcId = Guid.NewGuid(), courtId = Guid.NewGuid();
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "ООО Ромашка"), ("inn", "7701000001"));
+        _db.Insert("Contact", ("contact_id", courtId), ("lastname", "Арбитражный суд города Москвы"), ("region1", "г. Москва"), ("city", ""), ("a_address", "ул. Большая Тульская, д. 17"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manProcId), ("manager_id", _managerId), ("deptor_id", debtorId), ("contact_id", courtId),
+            ("procedure_id", new Guid("00000006-0000-0000-0000-000000000000")), ("procedure_start", new DateTime(2024, 2, 1)), ("verdict_def_id", "А40-1/2024"),
+            ("beginfoundation", (short)0), ("appointfoundation", (short)0), ("begin_foundation_court", ""), ("appoint_foundation_court", ""));
+        Scalar($"UPDATE Manager SET sex = true, c_address = '101000, г. Москва, а/я 1' WHERE manager_id = '{_managerId}'");
+        using (var form = new GARTARO.Data.CS.FedresursMessages.FormFedresursMessagePrepare(OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(manProcId), new ManagerProcedureForms.PrepareBridge()))
+        using (var page = new PageScript(Page(PathHelper.FedresursMessagePreparePath), form))
+        {
+            var made = page.Run("el('text').value");
+            Assert.Contains("по делу № А40-1/2024", made);
+            Assert.Contains("Адрес для направления корреспонденции конкурсному управляющему: 101000, г. Москва, а/я 1.", made);
+
+            page.Run("el('text').value = 'Текст управляющего'");
+            page.Press("Должник");
+            page.Run("window.externalObj.success(Object.keys(pending)[0], '{}')");
+            page.Press("Опубликовать");
+
+            Assert.Equal(DialogResult.OK, form.DialogResult);
+            Assert.Equal("Текст управляющего", form.MessageData.Message.EditedText);
+        }
+    }
+
     public void Dispose()
     {
         typeof(AMABaseController).GetField("m_Inst", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
