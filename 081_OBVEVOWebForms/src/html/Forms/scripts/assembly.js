@@ -1,7 +1,7 @@
 // Shared by the four meeting pages of Assembly/ (132/140 AssemblyContentView; the section picks the page and the
 // meeting kind: index.basic creditors, index.comm committee, index.worker workers, index.developer building
 // creditors). The meetings of the procedure, the chosen meeting edited and saved, its participants, representatives,
-// agenda and documents (notices, bulletins, vote list, envelopes, PDF), the EFRSB messages and the data mart copy.
+// agenda and documents (notices, bulletins, vote list, envelopes, PDF), the EFRSB messages and the committee's data mart copy.
 var meeting = null, meetings = [];
 
 function say(value) {
@@ -26,6 +26,8 @@ function loadMeetings() {
 function participants() {
     var today = JSON.stringify(new Date());
     if (meetingKind === 'worker') { return parse(ext.GetWorkersForNotification(today)) || []; }
+    // A building participants' meeting notifies the creditors of its building (an empty id: none chosen).
+    if (meetingKind === 'developer') { return parse(ext.GetBuilderCreditorsForNotification(String((meeting && meeting.объектСтроительства || {}).building_id || ''), today)) || []; }
     return parse(ext.GetCreditorsForNotification(today)) || [];
 }
 
@@ -54,6 +56,12 @@ function assemblyStart() {
         var day = prompt('Дата и время собрания (ГГГГ/ММ/ДД ЧЧ:ММ)', '');
         // A new meeting's agenda starts empty (CreateNewAssembly reads its main questions).
         if (day) { fresh = { датаСобрания: day, вопросы: { основныеВопросы: [], дополнительныеВопросы: [], заявки: [] } }; addresses(fresh, day, false); }
+        // A building participants' meeting is held on one of the procedure's buildings, which the meeting keeps under its own names.
+        if (day && meetingKind === 'developer') {
+            choice('address', 'Объект строительства', parse(ext.GetListBuildersObjects()), fresh, 'объектСтроительства', 'building_name', null, function (b) {
+                fresh.объектСтроительства = b && { building_id: b.building_id, наименованиеОбъекта: b.building_name, адресОбъекта: b.building_address };
+            });
+        }
     });
     button('meetingButtons', 'Создать', function () {
         if (!fresh) { return; }
@@ -122,8 +130,8 @@ function assemblyStart() {
     button('efrsb', 'Сообщение о собрании', function () { sent(ext.ElrolorSendAboutAssembly(JSON.stringify(meeting || {}))); });
     button('efrsb', 'Сообщение о результатах', function () { sent(ext.ElrolorSendAboutResults(JSON.stringify(meeting || {}))); });
     button('efrsb', 'Коммерсантъ', function () { ext.OpenRequestContractKommersant(); });
-    // CheckDatamartConnection answers the text "True" or "False".
-    if (!ext.GetIsLocalDB() && String(ext.CheckDatamartConnection()) === 'True') {
+    // The committee's meetings alone go to the data mart; CheckDatamartConnection answers the text "True" or "False".
+    if (meetingKind === 'comm' && !ext.GetIsLocalDB() && String(ext.CheckDatamartConnection()) === 'True') {
         // The site's id of the meeting is kept in it (idСобранияНаВитрине); the removal takes that id alone.
         button('efrsb', 'На сайт', function () {
             var answer = parse(ext.CreateNewAssemblyOnDatamart(JSON.stringify(meeting || {}))) || {};
