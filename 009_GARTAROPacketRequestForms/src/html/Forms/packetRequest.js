@@ -44,6 +44,7 @@ function build(done) {
     if (!left) { ext.ShowAlert('Не выбраны запросы'); return; }
     chosen.forEach(function (r) {
         r.request.orgInfo.title = r.title.value; r.request.orgInfo.address = r.address.value;
+        r.request.receivers = r.request.type === 'debtor' ? [] : [{ orgInfo: r.request.orgInfo }];
         var made = function (body) {
             r.request.document = letter(r.request, body || '');
             if (--left === 0) { done(chosen.map(function (c) { return c.request; })); }
