@@ -29,7 +29,7 @@ function names(persons) {
 // The letter around a body: recipient, sender, number and date, the procedure, the body, the signature.
 function letter(request, body) {
     var data = { debtor: info.debtor, manager: info.manager, managerProcedure: info.managerProcedure, org: request.orgInfo,
-        about: names(request.personList), nowDate: info.nowDate, mailOutNumber: request.mailOutNumber || (info.mailOutInfo || {}).mailOutNumber };
+        about: names(request.personList), nowDate: info.nowDate, mailOutNumber: request.mailOutNumber };
     return fill('<p style="text-align: right">{{org.title}}<br>{{org.address}}</p>'
         + '<p style="text-align: right">{{managerProcedure.managerTitles.nominative}} {{manager.fullNames.nominative}}</p>'
         + '<p>Исх. № {{mailOutNumber}} от {{nowDate}}</p><p style="text-align: center"><b>Запрос</b></p>'
@@ -42,9 +42,10 @@ function letter(request, body) {
 function build(done) {
     var chosen = requests.filter(function (r) { return r.box.checked; }), left = chosen.length;
     if (!left) { ext.ShowAlert('Не выбраны запросы'); return; }
-    chosen.forEach(function (r) {
+    chosen.forEach(function (r, i) {
         r.request.orgInfo.title = r.title.value; r.request.orgInfo.address = r.address.value;
         r.request.receivers = r.request.type === 'debtor' ? [] : [{ orgInfo: r.request.orgInfo }];
+        r.request.mailOutNumber = (info.mailOutInfo.mailOutMask || '') + (info.mailOutInfo.lastNumber + 1 + i);
         var made = function (body) {
             r.request.document = letter(r.request, body || '');
             if (--left === 0) { done(chosen.map(function (c) { return c.request; })); }
