@@ -38,7 +38,7 @@ define([], function () {
                     html += '<h2>' + title(key) + '</h2>' + render(model[key]);
                 }
             }
-            if (data.managerSign) { html += '<p><img src="data:image/png;base64,' + data.managerSign + '"></p>'; }
+            if (data.managerSign) { html += '<p><img data-src=\'manager_sign.png\' /></p>'; }
             return html + '</body></html>';
         }
     };
