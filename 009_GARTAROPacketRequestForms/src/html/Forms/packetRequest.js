@@ -29,7 +29,7 @@ function names(persons) {
 // The letter around a body: recipient, sender, number and date, the procedure, the body, the signature.
 function letter(request, body) {
     var data = { debtor: info.debtor, manager: info.manager, managerProcedure: info.managerProcedure, org: request.orgInfo,
-        about: names(request.personList), nowDate: info.nowDate, mailOutNumber: request.mailOutNumber || (info.mailOutInfo || {}).mailOutNumber };
+        about: names(request.personList), nowDate: info.nowDate, mailOutNumber: request.mailOutNumber };
     return fill('<p style="text-align: right">{{org.title}}<br>{{org.address}}</p>'
         + '<p style="text-align: right">{{managerProcedure.managerTitles.nominative}} {{manager.fullNames.nominative}}</p>'
         + '<p>Исх. № {{mailOutNumber}} от {{nowDate}}</p><p style="text-align: center"><b>Запрос</b></p>'
@@ -42,8 +42,10 @@ function letter(request, body) {
 function build(done) {
     var chosen = requests.filter(function (r) { return r.box.checked; }), left = chosen.length;
     if (!left) { ext.ShowAlert('Не выбраны запросы'); return; }
-    chosen.forEach(function (r) {
+    chosen.forEach(function (r, i) {
         r.request.orgInfo.title = r.title.value; r.request.orgInfo.address = r.address.value;
+        r.request.receivers = r.request.type === 'debtor' ? [] : [{ orgInfo: r.request.orgInfo }];
+        r.request.mailOutNumber = (info.mailOutInfo.mailOutMask || '') + (info.mailOutInfo.lastNumber + 1 + i);
         var made = function (body) {
             r.request.document = letter(r.request, body || '');
             if (--left === 0) { done(chosen.map(function (c) { return c.request; })); }
@@ -66,7 +68,7 @@ var outputsHtml = '<fieldset><legend>Настройки</legend>'
     + '<label><input type="checkbox" id="isAttachCourtAct"> судебный акт</label> <label><input type="checkbox" id="isHighlightData"> выделять данные</label> <button id="saveSettings">Сохранить настройки</button></fieldset>'
     + '<fieldset><legend>Сохранение</legend>'
     + 'Папка <input id="path" size="50"> <button id="choose">Выбрать</button> <button id="open">Открыть</button>'
-    + '<select id="extension"><option>.doc</option><option>.docx</option><option>.pdf</option></select>'
+    + '<select id="extension"><option value="doc">.doc</option><option value="pdf">.pdf</option></select>'
     + '<label><input type="checkbox" id="saveAsOne"> одним файлом</label> <label><input type="checkbox" id="saveAsZip"> архивом</label>'
     + '<label><input type="checkbox" id="addToMailOut" checked> в исходящие</label> <input id="certificate" placeholder="сертификат" readonly> <button id="sign">Подписать ЭП</button></fieldset>'
     + '<div><button id="save">Сохранить</button> <button id="print">Печать</button> <button id="mailOut">В исходящие</button> <button id="envelopes">Конверты</button>'
