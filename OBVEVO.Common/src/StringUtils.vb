@@ -53,10 +53,10 @@ Public Module StringUtils
 
 #Region "Names"
 
-    ''' <summary>"Last, First Middle", as the contact lists show a person.</summary>
+    ''' <summary>"Last First Middle".</summary>
     Public Function FullName(firstName As String, middleName As String, lastName As String) As String
         Dim sb As New StringBuilder(If(lastName, String.Empty).Trim())
-        If Not String.IsNullOrEmpty(firstName) Then sb.AppendFormat(", {0} {1}", firstName.Trim(), If(middleName, String.Empty).Trim())
+        If Not String.IsNullOrEmpty(firstName) Then sb.AppendFormat(" {0} {1}", firstName.Trim(), If(middleName, String.Empty).Trim())
         Return sb.ToString().Trim()
     End Function
 
