@@ -327,4 +327,48 @@ public class PageScriptTests : IDisposable
         DB.g_Connection = null;
         _db.Dispose();
     }
+
+    /// <summary>A script run in the page as the forms' BrowserExtension.InvokeScript runs it (strict, as the body of a function).</summary>
+    static string Invoke(PageScript page, string script) =>
+        page.Run("(function () { 'use strict'; function execute() { " + script + " } return execute(); }());");
+
+    /// <summary>
+    /// A procedure moved to another type (ManagerProcedureForm.FillTabsForMove): the card reads its main tab, hands it back with
+    /// the new type through window.setContentForTab, and what CollectTabData reads then carries the new type and what was typed
+    /// after it. The tab's bridge is the card's MainTabExternal over the procedure's rows; the card itself hosts WPF controls,
+    /// which Mono cannot load, so its calls into the page are made here as it makes them.
+    /// </summary>
+    [Fact]
+    public void A_moved_procedures_main_tab_keeps_the_new_type_the_card_hands_it()
+    {
+        Guid debtorId = Guid.NewGuid(), realization = new Guid("0000000a-0000-0000-0000-000000000000"), restructuring = new Guid("00000009-0000-0000-0000-000000000000");
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "Иванов Иван Иванович"), ("fullname", "Иванов Иван Иванович"));
+        _db.Insert("ManagerProcedure", ("manproc_id", Guid.NewGuid()), ("manager_id", _managerId), ("deptor_id", debtorId), ("procedure_id", realization),
+            ("procedure_status", (short)0), ("is_iomanager", false), ("beginFoundation", (short)0), ("appointFoundation", (short)0), ("deceased_foundation", (short)0));
+        var procedure = OBVEVO.Data.BO.ManagerProcedureBO.GetById(_managerId, realization, debtorId).ManagerProcedure[0];
+        using (var card = new ProcedureCard())
+        using (var page = new PageScript(Page(PathHelper.ManagerProcedureProps), new ManagerProcedureForms.MainTabExternal(card, procedure,
+            OBVEVO.Data.BO.DeptorBO.GetById(debtorId).Deptor[0], OBVEVO.Data.BO.ManagerBO.GetById(_managerId).Manager[0])))
+        {
+            var tab = JsonConvert.DeserializeObject<OBVEVO.ManagerProcedureSerialization.ManProcGeneralTab>(Invoke(page, "return window.getContentFromTab();"));
+            tab.ProcedureType = new OBVEVO.ManagerProcedureSerialization.ManProcProcedureType { TypeId = restructuring, Title = "Реструктуризация долгов" };
+            Invoke(page, string.Format("{0}({1});", "window.setContentForTab", JsonConvert.SerializeObject(tab)));
+            page.Fill("courtCaseNumber", "А40-2/2024");
+
+            var collected = JsonConvert.DeserializeObject<OBVEVO.ManagerProcedureSerialization.ManProcGeneralTab>(Invoke(page, "return window.getContentFromTab();"));
+            Assert.Equal(restructuring, collected.ProcedureType.TypeId);
+            Assert.Equal("А40-2/2024", collected.CourtCaseNumber);
+        }
+    }
+
+    /// <summary>The card as its tabs' bridges reach it (IManagerProcedureForm).</summary>
+    class ProcedureCard : Form, OBVEVO.WebForms.Interfaces.IManagerProcedureForm
+    {
+        public void OpenKadArbitr(string caseNumber) { }
+        public void OpenModalBackgroundForm(OBVEVO.WebForms.Model.BwFormArgs bwArgs) { }
+        public void DeleteProcedure() { }
+        public void ReCreateActions() { }
+        public void SetTabReady(string tabName) { }
+        public IWin32Window GetFormAsOwner() => this;
+    }
 }
