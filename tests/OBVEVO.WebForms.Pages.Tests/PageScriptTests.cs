@@ -361,6 +361,26 @@ public class PageScriptTests : IDisposable
         }
     }
 
+    /// <summary>
+    /// The manager's registration (ManagerSearchForm2 in its full mode, its ManagerSearchBridge as the page's window.external):
+    /// the trial manager, which the bridge gives as plain text (its own "Тестов Тест Тестович 999999" where the licence server
+    /// is not reached), stands in the manager's fields, and the page's buttons are there.
+    /// </summary>
+    [Fact]
+    public void The_registration_page_opens_on_the_trial_managers_name_and_number()
+    {
+        using (var form = new ManagerProcedureForms.ManagerSearchForm2())
+        {
+            form.CreateControl();
+            using (var page = new PageScript(Page(PathHelper.ManagerSearchIndexPath), ((WebBrowser)form.Controls["WebBrowser1"]).ObjectForScripting))
+            {
+                Assert.Equal("Тестов Тест Тестович", page.Run("el('manager').getElementsByTagName('input')[0].value"));
+                Assert.Equal("Тестов,Тест,Тестович,999999", page.Run("[manager.lastName, manager.firstName, manager.middleName, manager.efrsb_numb].join()"));
+                Assert.Contains("Сохранить", page.Run("el('buttons').textContent"));
+            }
+        }
+    }
+
     /// <summary>The card as its tabs' bridges reach it (IManagerProcedureForm).</summary>
     class ProcedureCard : Form, OBVEVO.WebForms.Interfaces.IManagerProcedureForm
     {
