@@ -327,4 +327,25 @@ public class PageScriptTests : IDisposable
         DB.g_Connection = null;
         _db.Dispose();
     }
+
+    /// <summary>
+    /// A bank card opened from the debtor's accounts tab (140 DebtorCardForm, whose card names its dates dateOpCard and
+    /// dateOpcardStatus) and saved unchanged keeps the date it was issued and the date of its status.
+    /// </summary>
+    [Fact]
+    public void A_bank_card_saved_from_the_accounts_tab_keeps_its_issue_and_status_dates()
+    {
+        Guid debtorId = Guid.NewGuid(), cardId = Guid.NewGuid();
+        _db.Insert("Deptor", ("deptor_id", debtorId), ("name", "Иванов Иван Иванович"));
+        _db.Insert("DebtorBankCard", ("card_id", cardId), ("debtor_id", debtorId), ("bank_name", "ПАО Банк"), ("bank_address", ""), ("account_num", ""),
+            ("card_num", "1234"), ("card_exp_date", ""), ("comments", ""), ("card_status", (short)2), ("is_virtual", false), ("transfer_date", new DateTime(2024, 3, 1)), ("status_changed_date", new DateTime(2024, 4, 2)));
+        using (var form = new CreditorClaims.DebtorCardForm(debtorId, Guid.Empty, _managerId, cardId, false, true))
+        using (var page = new PageScript(Page(PathHelper.DebtorCardPropsIndexPath), form))
+        {
+            page.Press("Сохранить");
+
+            Assert.Equal(new DateTime(2024, 3, 1), Scalar($"SELECT transfer_date FROM DebtorBankCard WHERE card_id = '{cardId}'"));
+            Assert.Equal(new DateTime(2024, 4, 2), Scalar($"SELECT status_changed_date FROM DebtorBankCard WHERE card_id = '{cardId}'"));
+        }
+    }
 }
