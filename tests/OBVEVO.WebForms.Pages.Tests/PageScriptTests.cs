@@ -1,6 +1,7 @@
 using System;
 using System.Globalization;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Runtime.Serialization;
 using System.Threading;
@@ -266,6 +267,12 @@ public class PageScriptTests : IDisposable
             var folder = page.Run("el('folder').value");
             page.Press("Выбрать папку");
             Assert.Equal(folder, page.Run("el('folder').value"));
+            // The form's worker reads the procedure's folder from the database, then shows the folder dialog: the dialog is
+            // cancelled once it is up, so that the worker is done with the connection before the test closes it.
+            Form dialog = null;
+            Assert.True(SpinWait.SpinUntil(() => (dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "DialogForm")) != null, 10000));
+            dialog.DialogResult = DialogResult.Cancel;
+            Assert.True(SpinWait.SpinUntil(() => !dialog.Visible, 10000));
 
             page.Run("window.externalObj.success(Object.keys(pending)[0], '/home/user/notices')");
             Assert.Equal("/home/user/notices", page.Run("el('folder').value"));
