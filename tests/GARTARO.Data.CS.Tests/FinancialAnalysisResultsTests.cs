@@ -1,5 +1,6 @@
 using System.Linq;
 using System.Windows.Forms;
+using GARTARO.Data.CS.FA.Controllers;
 using GARTARO.Data.CS.FA.Controls;
 using GARTARO.Data.CS.FA.Forms;
 using OBVEVO.Domain.FA;
@@ -41,5 +42,14 @@ public class FinancialAnalysisResultsTests
             Assert.Contains("О ПРИЗНАНИИ ГРАЖДАНИНА БАНКРОТОМ И ПЕРЕХОДЕ К ПРОЦЕДУРЕ РЕАЛИЗАЦИИ ИМУЩЕСТВА", text);
             Assert.Contains("СРЕДСТВА КРЕДИТОРА", text);
         }
+    }
+
+    /// <summary>The texts the report's editor writes for the conclusions it is handed (indexed by their values).</summary>
+    [Fact]
+    public void The_default_texts_say_the_conclusions()
+    {
+        Assert.EndsWith("должника невозможно", InfoAboutFADebtorPhysicalController.GetDefaultTypeTextForInfoAboutRestoringDebtor()[(int)Восстановить.Невозможно]);
+        Assert.EndsWith("должника возможно", InfoAboutFADebtorPhysicalController.GetDefaultTypeTextForInfoAboutRestoringDebtor()[(int)Восстановить.Возможно]);
+        Assert.EndsWith("управляющему достаточно", InfoAboutFADebtorPhysicalController.GetDefaultTypeTextForInfoSufficiencyCoverPayingRemunerationAU()[(int)Средств.Достаточно]);
     }
 }

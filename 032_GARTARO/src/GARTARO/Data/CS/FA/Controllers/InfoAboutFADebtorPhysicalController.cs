@@ -201,8 +201,8 @@ namespace GARTARO.Data.CS.FA.Controllers
         public static string[] GetDefaultTypeTextForInfoAboutRestoringDebtor()
         {
             // Index 0 is an empty string because the ComboBox selects by id and the first item has
-            // id 0. Index 1 means "impossible" and index 2 means "possible".
-            return new string[] { "", "Восстановить платежеспособность должника невозможно", "Восстановить платежеспособность должника возможно" };
+            // id 0. Indexed by Восстановить: 1 (Возможно) means "possible" and 2 (Невозможно) "impossible".
+            return new string[] { "", "Восстановить платежеспособность должника возможно", "Восстановить платежеспособность должника невозможно" };
         }
 
         /// <summary>
