@@ -86,8 +86,6 @@ namespace valvinia.Tests
                     Номер_расчётного_счёта = "40817810000000000009",
                     Должник = new valvinia.mod.Должник { ama_id = debtor.ToString("B"), ИНН = "500100732261", фамилия = "Орлов" },
                     АУ = new valvinia.mod.АУ { ama_id = manager.ToString("B"), ИНН = "770000000002", фамилия = "Петров" } } };
-                // Mono's JavaScriptSerializer leaves the request's Cyrillic-named fields empty, so the order
-                // reaches the backend as the typed request.
                 new valvinia.rmyf.Backend { connection = Connection.Create(m_db.ConnectionString), связь_с_LORDATEC = m_host }.bextract_store_request(new valvinia.rmyf.bextract.store.Req {
                     В_процедуре = "текущей", По_счетам = "всем_основным", За_период = "выбранный",
                     выбранный_период = new valvinia.rmyf.bextract.store.Req.Период { с_даты = "2024-01-01", по_дату = "2024-01-31" } });

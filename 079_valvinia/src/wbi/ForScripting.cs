@@ -16,7 +16,7 @@ namespace valvinia.wbi {
 
 		public static T from_json<T>( object data) {
 			// The body is taken through ToString, so post data is expected to be JSON text.
-			return js_serializer.Deserialize<T>( data.ToString());
+			return Newtonsoft.Json.JsonConvert.DeserializeObject<T>( data.ToString());
 		}
 
 		public static T from_url<T>( object data) where T:class , new() {
