@@ -63,7 +63,7 @@ namespace BankStatementImport
                 if (!String.IsNullOrEmpty(mpRow.subsidiary))
                 {
                     // A stored value that deserializes to null is handled by the null check below.
-                    rawMessageStrings = new JavaScriptSerializer().Deserialize<List<SubsidiaryInfo>>(mpRow.subsidiary);
+                    rawMessageStrings = Newtonsoft.Json.JsonConvert.DeserializeObject<List<SubsidiaryInfo>>(mpRow.subsidiary);
                 }
                 else
                 {
