@@ -1196,7 +1196,7 @@ Namespace OBVEVO.Interop
                 ' reflects that.
                 If Not manProcRow.IssubsidiaryNull Then
                     Dim jss As New JavaScriptSerializer()
-                    subsidiaryList = jss.Deserialize(Of List(Of Domain.Procedures.SubsidiaryInfo))(manProcRow.subsidiary)
+                    subsidiaryList = JsonConvert.DeserializeObject(Of List(Of Domain.Procedures.SubsidiaryInfo))(manProcRow.subsidiary)
                 End If
 
                 Dim cacheList = New Global.GARTARO.Subsidiary.Data.BO.ProsecutionBO(OBVEVO.Data.DB.g_Connection, manProcRow.manproc_id).GetAllProsecutionsFull()
@@ -1274,7 +1274,7 @@ Namespace OBVEVO.Interop
 
                 If Not manProcRow.IssubsidiaryNull Then
                     Dim jss As New JavaScriptSerializer()
-                    subsidiaryList = jss.Deserialize(Of List(Of Domain.Procedures.SubsidiaryInfo))(manProcRow.subsidiary)
+                    subsidiaryList = JsonConvert.DeserializeObject(Of List(Of Domain.Procedures.SubsidiaryInfo))(manProcRow.subsidiary)
                     ' The dates of stored entries are cleared, so only entries built from
                     ' prosecutions carry ДатаТребований into the message adapter.
                     subsidiaryList.ForEach(Sub(j) j.ДатаТребований = Nothing)
@@ -1343,7 +1343,7 @@ Namespace OBVEVO.Interop
 
                 If Not manProcRow.IssubsidiaryNull Then
                     Dim jss As New JavaScriptSerializer()
-                    subsidiaryList = jss.Deserialize(
+                    subsidiaryList = JsonConvert.DeserializeObject(
                         Of List(Of Domain.Procedures.SubsidiaryInfo))(manProcRow.subsidiary)
                     subsidiaryList.ForEach(Sub(j) j.ДатаТребований = Nothing)
                 End If
@@ -1426,7 +1426,7 @@ Namespace OBVEVO.Interop
 
                 If Not manProcRow.IssubsidiaryNull Then
                     Dim js = New JavaScriptSerializer()
-                    subsidiaryList = js.Deserialize(Of List(Of Domain.Procedures.SubsidiaryInfo))(manProcRow.subsidiary)
+                    subsidiaryList = JsonConvert.DeserializeObject(Of List(Of Domain.Procedures.SubsidiaryInfo))(manProcRow.subsidiary)
                     subsidiaryList.ForEach(Sub(j) j.ДатаТребований = Nothing)
                 End If
 
