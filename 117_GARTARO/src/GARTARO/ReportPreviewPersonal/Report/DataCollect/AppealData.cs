@@ -19,7 +19,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             var appealsStr = manProcRow.appeals;
             // appeals holds a JSON array of ЖалобаМодель. A JSON null gives a null list and
             // returns an empty array, while malformed JSON throws.
-            var appealModelList = new JavaScriptSerializer().Deserialize<List<ЖалобаМодель>>(appealsStr);
+            var appealModelList = Newtonsoft.Json.JsonConvert.DeserializeObject<List<ЖалобаМодель>>(appealsStr);
             var result = new List<Жалоба>();
             if (appealModelList != null && appealModelList.Count > 0)
             {

@@ -29,7 +29,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         {
             var listMeasures = new List<Мера>();
             var jsMeasures =
-                new JavaScriptSerializer().Deserialize<List<МераМодель>>(manProcRow.measure);
+                Newtonsoft.Json.JsonConvert.DeserializeObject<List<МераМодель>>(manProcRow.measure);
             // The deserializer yields null for empty JSON, in which case only letter-based
             // measures are returned.
             if (jsMeasures != null)
@@ -103,7 +103,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         {
             var listMeasures = new List<Мера>();
             var jsMeasures =
-                new JavaScriptSerializer().Deserialize<List<МераМодель>>(dataBuffer.ManagerProcedureRow.measure);
+                Newtonsoft.Json.JsonConvert.DeserializeObject<List<МераМодель>>(dataBuffer.ManagerProcedureRow.measure);
             if (jsMeasures != null)
             {
                 foreach (var jsSimpelMeasure in jsMeasures)
