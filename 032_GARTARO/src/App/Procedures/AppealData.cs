@@ -18,7 +18,7 @@ namespace App.Procedures
         public static Жалоба[] Collect(ManagerProcedureDS.ManagerProcedureRow manProcRow, DateTime? dateReport = null)
         {
             var jsonSerializer = new JavaScriptSerializer();
-            var appealModels = jsonSerializer.Deserialize<List<ЖалобаМодель>>(manProcRow.IsappealsNull() ? "null" : manProcRow.appeals);
+            var appealModels = Newtonsoft.Json.JsonConvert.DeserializeObject<List<ЖалобаМодель>>(manProcRow.IsappealsNull() ? "null" : manProcRow.appeals);
             List<Жалоба> appeals = new List<Жалоба>();
             if (appealModels != null && appealModels.Count > 0)
             {

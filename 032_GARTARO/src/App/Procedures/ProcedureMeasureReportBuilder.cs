@@ -22,7 +22,7 @@ namespace App.Procedures
         public static Мера[] GetMeasures(ManagerProcedureRow row, DateTime? dateFrom = null)
         {
             var measures = new List<Мера>();
-            List<МераМодель> managerProcedureMeasures = new JavaScriptSerializer().Deserialize<List<МераМодель>>(row.measure);
+            List<МераМодель> managerProcedureMeasures = Newtonsoft.Json.JsonConvert.DeserializeObject<List<МераМодель>>(row.measure);
             if (managerProcedureMeasures != null)
             {
                 foreach (МераМодель measure in managerProcedureMeasures)
