@@ -552,7 +552,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
             End If
 
             Try
-                _appeals = New JavaScriptSerializer().Deserialize(Of List(Of AppealItem))(jsonString)
+                _appeals = JsonConvert.DeserializeObject(Of List(Of AppealItem))(jsonString)
                 RefreshAppealsList()
             Catch ex As Exception
                 ' Parse errors come out as a BOException that keeps the cause.

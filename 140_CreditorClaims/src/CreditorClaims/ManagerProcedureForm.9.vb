@@ -317,7 +317,7 @@ Partial Public Class ManagerProcedureForm
             If JsonMeasureInfoList Is Nothing Or String.IsNullOrEmpty(JsonMeasureInfoList) Then
                 _measures = New List(Of OBVEVO.Domain.Procedures.MeasureInfo)
             Else
-                _measures = New System.Web.Script.Serialization.JavaScriptSerializer().Deserialize(Of List(Of OBVEVO.Domain.Procedures.MeasureInfo))(JsonMeasureInfoList)
+                _measures = Newtonsoft.Json.JsonConvert.DeserializeObject(Of List(Of OBVEVO.Domain.Procedures.MeasureInfo))(JsonMeasureInfoList)
             End If
 
             ' The count is taken before sorting and numbering, so letter-derived measures start at
