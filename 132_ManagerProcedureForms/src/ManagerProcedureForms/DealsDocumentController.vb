@@ -103,8 +103,7 @@ Namespace ManagerProcedureForms
     ''' <param name="contentJson">Данные сделок в виде JSON</param>
     ''' <param name="category">Вид заявления</param>
     Public Sub GenerateReport(ByVal contentJson As String, ByVal category As Integer)
-      Dim lst = (New System.Web.Script.Serialization.JavaScriptSerializer() With {
-          .MaxJsonLength = Int32.MaxValue}).Deserialize(Of Сделки)(contentJson)
+      Dim lst = JsonConvert.DeserializeObject(Of Сделки)(contentJson)
       Dim manproDTS = BO.ManagerProcedureBO.GetByManProcId(AMAState.ManProcId)
 
 
@@ -186,7 +185,7 @@ Namespace ManagerProcedureForms
       Dim _deals As List(Of Сделки) = Nothing
 
       If (Not _manPro.Isdeal_jsonNull) AndAlso (Not String.IsNullOrEmpty(_manPro.deal_json)) Then
-        _deals = New JavaScriptSerializer().Deserialize(Of BankrupsyModel)(_manPro.deal_json).Сделки
+        _deals = JsonConvert.DeserializeObject(Of BankrupsyModel)(_manPro.deal_json).Сделки
       Else
         _deals = New List(Of Сделки)
       End If
