@@ -956,7 +956,7 @@ Partial Public Class ActionEditForm
             ' _contextName carries the current deal as JSON. Without it, every field is filled
             ' with underscore blanks.
             If Not String.IsNullOrEmpty(_contextName) Then
-                Dim currentDeal As Сделки = New System.Web.Script.Serialization.JavaScriptSerializer().Deserialize(Of Сделки)(_contextName)
+                Dim currentDeal As Сделки = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Сделки)(_contextName)
 
                 entryPurchaseAgreement.AppendFormat("<name>" & currentDeal.Контрагент.Наименование & "</name>\r\n")
                 entryPurchaseAgreement.AppendFormat("<inn>" & currentDeal.Контрагент.Инн & "</inn>\r\n")

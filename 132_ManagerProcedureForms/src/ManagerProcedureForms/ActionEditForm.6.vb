@@ -162,7 +162,7 @@ Partial Public Class ActionEditForm
                         If Not String.IsNullOrWhiteSpace(_contextName) Then
                             Dim pr = OBVEVO.Reports.BO.PropsBO.FindPropsRow(_generationContext.paramCache.Props, "deal_sum")
                             If pr IsNot Nothing Then
-                                Dim deal = (New System.Web.Script.Serialization.JavaScriptSerializer).Deserialize(Of OBVEVO.Domain.Deals.Сделки)(_contextName)
+                                Dim deal = Newtonsoft.Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.Deals.Сделки)(_contextName)
                                 ' TryParse uses the current culture, so "1500.50" becomes
                                 ' "1500,50" and reads as 1500.5 only where the comma is the
                                 ' decimal separator; where the comma groups thousands the same
