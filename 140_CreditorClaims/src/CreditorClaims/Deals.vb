@@ -285,7 +285,7 @@ Namespace CreditorClaims
             m_objs.MaxJsonLength = Int32.MaxValue
             ' This runs before the Try, so malformed JSON from the page propagates to the script
             ' caller instead of raising the template alert.
-            Dim modelImp As Сделки = m_objs.Deserialize(Of Сделки)(dealList)
+            Dim modelImp As Сделки = JsonConvert.DeserializeObject(Of Сделки)(dealList)
             Dim managerProcedure As ManagerProcedureDS = BO.ManagerProcedureBO.GetByManProcId(Me.AMAState.ManProcId)
             Try
                 ' Applications are refused in the observation procedure before any template lookup
@@ -363,7 +363,7 @@ Namespace CreditorClaims
             ' This reads the row cached by LoadDealsJson, so only deals saved through
             ' SaveDealsJson are seen. Unsaved edits on the page are not.
             If Not managerProcRow.Isdeal_jsonNull AndAlso Not String.IsNullOrEmpty(managerProcRow.deal_json) Then
-                Dim modelImp As BankrupsyModel = New JavaScriptSerializer().Deserialize(Of BankrupsyModel)(managerProcRow.deal_json)
+                Dim modelImp As BankrupsyModel = JsonConvert.DeserializeObject(Of BankrupsyModel)(managerProcRow.deal_json)
                 deals = modelImp.Сделки
             Else
                 deals = New List(Of Сделки)()
