@@ -860,7 +860,7 @@ Partial Public Class ActionDocumentForm
                                 ' to be completed by hand.
                                 If Not String.IsNullOrEmpty(DealJson) Then
                                     Dim jss As New JavaScriptSerializer
-                                    Dim deal As Сделки = jss.Deserialize(Of Сделки)(DealJson)
+                                    Dim deal As Сделки = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Сделки)(DealJson)
 
                                     nsb.AppendFormat("<name>" & deal.Контрагент.Наименование & "</name>\r\n")
                                     nsb.AppendFormat("<inn>" & deal.Контрагент.Инн & "</inn>\r\n")

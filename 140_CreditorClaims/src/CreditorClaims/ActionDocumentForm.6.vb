@@ -126,7 +126,7 @@ Partial Public Class ActionDocumentForm
                         If Not String.IsNullOrWhiteSpace(DealJson) Then
                             Dim debtorDeductionAdvanceDebt = OBVEVO.Reports.BO.PropsBO.FindPropsRow(_generationContext.paramCache.Props, "deal_sum")
                             If debtorDeductionAdvanceDebt IsNot Nothing Then
-                                Dim model = New System.Web.Script.Serialization.JavaScriptSerializer().Deserialize(Of OBVEVO.Domain.Deals.Сделки)(DealJson)
+                                Dim model = Newtonsoft.Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.Deals.Сделки)(DealJson)
                                 ' The value is parsed with the current culture, so the dot becomes
                                 ' a comma for cultures whose decimal separator is a comma. Under
                                 ' such a culture "1500.50" becomes "1500,50" and parses as 1500.5.
