@@ -78,7 +78,7 @@ namespace OBVEVO.WebForms
             {
                 try
                 {
-                    var model = _serializer.Deserialize<AddressModel>(value);
+                    var model = Newtonsoft.Json.JsonConvert.DeserializeObject<AddressModel>(value);
                     _addressModelString = value;
                     AddressModel = model;
                 }
