@@ -200,10 +200,10 @@ namespace OBVEVO.Domain.Address
                 var model = new AddressModel();
                 try
                 {
-                    // JavaScriptSerializer binds the JSON keys by the Cyrillic field names, so the
+                    // The JSON keys bind to the fields by their Cyrillic names, so the
                     // page script must send keys such as "индекс" and "город". Fields are copied
                     // one by one because a constructor cannot replace this.
-                    model = jss.Deserialize<AddressModel>(addressJSONString);
+                    model = JsonConvert.DeserializeObject<AddressModel>(addressJSONString);
                     this.индекс = model.индекс;
                     this.субъект = model.субъект;
                     this.район = model.район;
