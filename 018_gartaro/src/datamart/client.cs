@@ -911,7 +911,7 @@ namespace gartaro.datamart
       }
 
       JavaScriptSerializer js = new JavaScriptSerializer();
-      return js.Deserialize<Рабочий_календарь[]>(json);
+      return Newtonsoft.Json.JsonConvert.DeserializeObject<Рабочий_календарь[]>(json);
     }
     #endregion
 

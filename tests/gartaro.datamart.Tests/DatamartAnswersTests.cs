@@ -1,0 +1,62 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Text;
+using System.Threading.Tasks;
+using gartaro.datamart;
+using Xunit;
+
+/// <summary>
+/// The data mart's answers as the client reads them (a local HTTP server on this machine stands for the data mart,
+/// at the address the program gives the client: the DataMartLink setting with "/api.php").
+/// </summary>
+public class DatamartAnswersTests
+{
+    /// <summary>Answers each request by the first key its path ends with, else {"ok":true}; records "path?query".</summary>
+    static HttpListener Serve(Dictionary<string, string> answers, List<string> asked, out string apiUrl)
+    {
+        var probe = new TcpListener(IPAddress.Loopback, 0);
+        probe.Start(); int port = ((IPEndPoint)probe.LocalEndpoint).Port; probe.Stop();
+        var listener = new HttpListener();
+        listener.Prefixes.Add($"http://127.0.0.1:{port}/");
+        listener.Start();
+        Task.Run(() =>
+        {
+            while (listener.IsListening)
+            {
+                HttpListenerContext ctx;
+                try { ctx = listener.GetContext(); } catch (Exception) { return; }
+                var path = ctx.Request.Url.AbsolutePath;
+                lock (asked) asked.Add(path.Substring(path.LastIndexOf('/') + 1) + ctx.Request.Url.Query);
+                var body = Encoding.UTF8.GetBytes(answers.Where(a => path.EndsWith(a.Key)).Select(a => a.Value).FirstOrDefault() ?? "{\"ok\":true}");
+                ctx.Response.ContentType = "application/json; charset=utf-8";
+                ctx.Response.OutputStream.Write(body, 0, body.Length);
+                ctx.Response.Close();
+            }
+        });
+        apiUrl = $"http://127.0.0.1:{port}/api.php";
+        return listener;
+    }
+
+    [Fact]
+    public void Work_calendars_from_the_data_mart_give_the_working_days_of_the_year()
+    {
+        var asked = new List<string>();
+        var listener = Serve(new Dictionary<string, string> { ["/GetWcalendar"] =
+            "[{\"Год\":2031,\"Регион\":{\"ОКАТО\":\"45\",\"Наименование\":\"Москва\"},\"Revision\":7,\"Дни_календаря\":" +
+            "{\"Январь\":[{\"день\":\"1\",\"рабочий\":\"0\"},{\"день\":\"2\",\"рабочий\":\"0\"}],\"Февраль\":[{\"день\":\"1\",\"рабочий\":\"1\"}]}}]" }, asked, out var url);
+        var fm = Path.Combine(Path.GetTempPath(), "wcal-" + Guid.NewGuid().ToString("N"));
+        try
+        {
+            Рабочие_календари.Использовать_путь_к_файловому_хранилищу(fm);
+            Рабочие_календари.Обновить_с_сервера(new Client(url), null, 24);
+
+            Assert.Equal(new[] { false, false, true }, Рабочие_календари.Дни_года(2031));
+            Assert.True(File.Exists(Path.Combine(fm, "Рабочие календари", "2031_45.json")));
+        }
+        finally { listener.Stop(); if (Directory.Exists(fm)) Directory.Delete(fm, true); }
+    }
+}
