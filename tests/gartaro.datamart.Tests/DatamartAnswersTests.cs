@@ -59,4 +59,33 @@ public class DatamartAnswersTests
         }
         finally { listener.Stop(); if (Directory.Exists(fm)) Directory.Delete(fm, true); }
     }
+
+    class Source : IИсточник_имущества_в_LORDATEC_для_экспозиции2
+    {
+        public readonly ОбъектКМ_для_экспозиции Flat = new ОбъектКМ_для_экспозиции { ID_Object = "A", Краткое_наименование = "Квартира", Категория = "Недвижимость" };
+        public IEnumerator<ОбъектКМ_для_экспозиции_digest> Читать_все_объекты_КМ(Процедура_над_должником процедура) =>
+            new List<ОбъектКМ_для_экспозиции_digest> { new ОбъектКМ_для_экспозиции_digest { ID_Object = "A", md5 = Flat.md5(),
+                Документы = new List<Документ_к_ОбъектуКМ> { new Документ_к_ОбъектуКМ { filename = "a.jpg" } } } }.GetEnumerator();
+        public ОбъектКМ_для_экспозиции Получить_объект_КМ(Процедура_над_должником процедура, string id) => Flat;
+        public List<ОбъектКМ_для_экспозиции> Получить_объекты_КМ(Процедура_над_должником процедура, IList<string> ids) => ids.Select(i => Flat).ToList();
+        public Документ_для_экспозиции_на_загрузку Подготовить_документ_для_загрузки(Процедура_над_должником процедура, string id, string filename) =>
+            new Документ_для_экспозиции_на_загрузку { ID_Object = id, filename = filename, content = Encoding.UTF8.GetBytes(filename) };
+    }
+
+    [Fact]
+    public void Exposure_sync_deletes_the_photo_removed_since_and_sends_the_unchanged_one_not_again()
+    {
+        var source = new Source();
+        var asked = new List<string>();
+        var listener = Serve(new Dictionary<string, string> { ["/GetExposureAssetDigestsOrderedBy_ID_Object"] =
+            "{\"id_MProcedure\":\"P1\",\"total_count\":1,\"portion\":[{\"ID_Object\":\"A\",\"md5\":\"" + source.Flat.md5() +
+            "\",\"Документы\":[{\"filename\":\"a.jpg\",\"md5\":\"1\",\"size\":5},{\"filename\":\"old.jpg\",\"md5\":\"2\",\"size\":7}]}]}" }, asked, out var url);
+        try
+        {
+            new Обмен_данных_экспозиции_КМ(source, new Client(url)).Синхронизировать_объекты_КМ_на_экспозицию(new Процедура_над_должником());
+        }
+        finally { listener.Stop(); }
+
+        Assert.Equal(new[] { "GetExposureAssetDigestsOrderedBy_ID_Object?max_portion_size=100", "DeleteExposureDocuments?id_MProcedure=P1&ID_Object=A" }, asked);
+    }
 }

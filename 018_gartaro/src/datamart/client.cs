@@ -635,7 +635,7 @@ namespace gartaro.datamart
 
       try
       {
-        return js.Deserialize<Имущество_для_экспозиции_digest>(body);
+        return Newtonsoft.Json.JsonConvert.DeserializeObject<Имущество_для_экспозиции_digest>(body);
       }
       catch (System.Exception e)
       {
