@@ -127,7 +127,7 @@ namespace gartaro.datamart
       }
 
       JavaScriptSerializer js = new JavaScriptSerializer();
-      return js.Deserialize<ProcedureStart[]>(json);
+      return Newtonsoft.Json.JsonConvert.DeserializeObject<ProcedureStart[]>(json);
     }
     #region Auth
     void do_auth(string url, string post_body)
