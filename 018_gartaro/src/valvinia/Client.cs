@@ -362,7 +362,7 @@ namespace gartaro.valvinia
             JavaScriptSerializer se = new JavaScriptSerializer();
             try
             {
-                return se.Deserialize<T>(response_body);
+                return Newtonsoft.Json.JsonConvert.DeserializeObject<T>(response_body);
             }
             catch (System.Exception ex)
             {
