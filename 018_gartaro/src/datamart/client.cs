@@ -127,7 +127,7 @@ namespace gartaro.datamart
       }
 
       JavaScriptSerializer js = new JavaScriptSerializer();
-      return js.Deserialize<ProcedureStart[]>(json);
+      return Newtonsoft.Json.JsonConvert.DeserializeObject<ProcedureStart[]>(json);
     }
     #region Auth
     void do_auth(string url, string post_body)
@@ -635,7 +635,7 @@ namespace gartaro.datamart
 
       try
       {
-        return js.Deserialize<Имущество_для_экспозиции_digest>(body);
+        return Newtonsoft.Json.JsonConvert.DeserializeObject<Имущество_для_экспозиции_digest>(body);
       }
       catch (System.Exception e)
       {
@@ -911,7 +911,7 @@ namespace gartaro.datamart
       }
 
       JavaScriptSerializer js = new JavaScriptSerializer();
-      return js.Deserialize<Рабочий_календарь[]>(json);
+      return Newtonsoft.Json.JsonConvert.DeserializeObject<Рабочий_календарь[]>(json);
     }
     #endregion
 
