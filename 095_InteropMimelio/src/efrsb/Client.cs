@@ -173,7 +173,7 @@ namespace Interop.Mimelio.efrsb
             HttpStatusCode status;
             String str = SendGetRequest(url, out status);
             CheckResponseStatus(status, str, "Процедуры_для_АУ");
-            return jsSerializer.Deserialize<List<Процедура>>(str);
+            return Newtonsoft.Json.JsonConvert.DeserializeObject<List<Процедура>>(str);
         }
 
         public List<СРО> Список_СРО_АУ()
