@@ -182,7 +182,7 @@ namespace Interop.Mimelio.efrsb
             HttpStatusCode status;
             String str = SendGetRequest(url, out status);
             CheckResponseStatus(status, str, "Список_СРО_АУ");
-            return jsSerializer.Deserialize<List<СРО>>(str);
+            return Newtonsoft.Json.JsonConvert.DeserializeObject<List<СРО>>(str);
         }
 
         public List<АУ> АУ_по_строке_поиска(string q)
