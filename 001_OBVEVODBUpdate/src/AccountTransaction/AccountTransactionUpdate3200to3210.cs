@@ -186,8 +186,13 @@ namespace OBVEVO.DBUpdate.AccountTransaction
                         {
                             deptorAccount = deptorAccounts.DeptorAccount[0];
                         }
-                        // When the procedure has no type-3 account, the amount is still zeroed
-                        // below, but it is not added to any balance.
+                        // When the procedure has no type-3 account, a placeholder is created and
+                        // inserted first, so the amount is always added to a balance.
+                        if (deptorAccount == null)
+                        {
+                            deptorAccount = CreateDeptorAccountRow(deptorAccounts, account);
+                            InsertDeptorAccounts(deptorAccounts);
+                        }
                         if (deptorAccount != null)
                         {
                             // A null starting balance is replaced by the amount instead of being
