@@ -267,6 +267,7 @@ namespace OBVEVO.DBUpdate.AccountUpdate
        private IDbCommand GetAccountUpdateCommand()
        {
            IDbCommand cmdUpdate = this.connection.CreateCommand();
+           cmdUpdate.Transaction = this.updateTrans;
            cmdUpdate.CommandText = @"UPDATE Account SET manproc_id = @manproc_id, account_name = @account_name, notes = @notes , inreport = @inreport, author = @author, is_main = @is_main, account_group = @account_group WHERE account_id = @account_id";
            cmdUpdate.AddParameterWithoutValue("@manproc_id", DbType.Guid, 0, "manproc_id");
            cmdUpdate.AddParameterWithoutValue("@account_name", DbType.String, 100, "account_name");
@@ -282,6 +283,7 @@ namespace OBVEVO.DBUpdate.AccountUpdate
        private IDbCommand GetAccountInsertCommand()
        {
            IDbCommand cmdInsert = this.connection.CreateCommand();
+           cmdInsert.Transaction = this.updateTrans;
            cmdInsert.CommandText = @"INSERT INTO Account (account_id, manproc_id, account_name, notes, inreport, author, is_main, account_group) VALUES (@account_id, @manproc_id, @account_name, @notes, @inreport, @author, @is_main, @account_group)";
 
            cmdInsert.AddParameterWithoutValue("@account_id", DbType.Guid, 0, "account_id");
@@ -299,6 +301,7 @@ namespace OBVEVO.DBUpdate.AccountUpdate
        private IDbCommand GetAccountTransactionInsertCommand()
        {
            IDbCommand cmdInsert = this.connection.CreateCommand();
+           cmdInsert.Transaction = this.updateTrans;
            cmdInsert.CommandText = @"INSERT INTO AccountTransaction (transaction_id, account_id, transaction_type, transaction_date, date_created, amount, payment_date, is_outcome_on_procedure, outcome_is_confirmed, has_pinned_file) VALUES (@transaction_id, @account_id, @transaction_type, @transaction_date, @date_created, @amount, @payment_date, @is_outcome_on_procedure, @outcome_is_confirmed, @has_pinned_file)";
 
            cmdInsert.AddParameterWithoutValue("@transaction_id", DbType.Guid, 0, "transaction_id");
