@@ -169,10 +169,9 @@ namespace OBVEVO.DBUpdate.AccountUpdate
             try
             {
                 this.InsertAccountRow(dbConnection, updateTrans, accountDS);
-                // Index 0 is the first row in name order, which is not necessarily the row added
-                // just before.
-                AccountDS newAccountTransDS = this.addTransaction(accountDS.Account[0].account_id);
-                this.addNewTransaction(dbConnection, updateTrans, accountDS);
+                // The last row in the table is the row added just before.
+                AccountDS newAccountTransDS = this.addTransaction(accountDS.Account[accountDS.Account.Count - 1].account_id);
+                this.addNewTransaction(dbConnection, updateTrans, newAccountTransDS);
             }
             catch (Exception ex)
             {
@@ -344,7 +343,7 @@ namespace OBVEVO.DBUpdate.AccountUpdate
             initCommand.Append("VALUES (@transaction_id, @account_id, @transaction_type, ");
             // The parameter names here must match those added below one for one, since values are
             // bound by name.
-            initCommand.Append("@date_created, @amount, @category, ");
+            initCommand.Append("@transaction_date, @date_created, @amount, @category, ");
             initCommand.Append("@subcategory, @notes, @deptor_account_id, ");
             initCommand.Append("@merge_id, @docnum, @docdate, ");
             initCommand.Append("@doctype, @payer, @payment_date, ");

@@ -1,0 +1,32 @@
+using System;
+using Newtonsoft.Json.Linq;
+using OBVEVO.DBUpdate;
+using OBVEVO.DBUpdate.AccountUpdate;
+using OBVEVO.DBUpdate.DebtorUpdate;
+using OBVEVO.DBUpdate.ItemList;
+using Xunit;
+
+/// <summary>Steps on the rows that once broke them: new accounts, empty lists, links without actions.</summary>
+public class MendedStepTests
+{
+    [Fact]
+    public void NewDepositAndPledgeAccountsGetTheirOpeningOperation()
+    {
+        using (var db = new SchemaDatabase())
+        {
+            Guid manager = Guid.NewGuid(), contact = Guid.NewGuid(), type = Guid.NewGuid(), procedure;
+            db.Insert("Manager", ("manager_id", manager), ("lastname", "Петров"));
+            db.Insert("Contact", ("contact_id", contact), ("lastname", "Петров"));
+            db.Insert("ProcedureList", ("procedure_id", type), ("name", "Конкурсное производство"));
+            procedure = db.Procedure(manager, "ООО Ромашка", 0);
+            db.Execute("UPDATE ManagerProcedure SET procedure_id = @p0, contact_id = @p1 WHERE manproc_id = @p2", type, contact, procedure);
+            db.Insert("Account", ("account_id", Guid.NewGuid()), ("manproc_id", procedure), ("account_name", "Прочий"));
+
+            new Update31201To3130().Update(db.Connection, null);
+
+            Assert.Equal(2L, db.Scalar("SELECT count(*) FROM Account A JOIN AccountTransaction T ON T.account_id = A.account_id " +
+                "WHERE A.account_name IN ('Задатки', 'Залоговый') AND T.transaction_type = 5 AND T.amount = 0 AND T.transaction_date IS NOT NULL"));
+            Assert.Equal(2L, db.Scalar("SELECT count(*) FROM AccountTransaction"));
+        }
+    }
+}
