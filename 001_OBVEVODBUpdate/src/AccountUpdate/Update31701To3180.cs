@@ -34,11 +34,11 @@ namespace OBVEVO.DBUpdate.AccountUpdate
 			{
                 Dictionary<Guid, bool> trans = getIncomesAndTransfers(dbConnection, updateTrans);
 
-				// Each id is updated with the stored flag, which is always true here; the loop
+				// Each id is updated with the stored flag inverted, which is always false here; the loop
 				// makes one round trip per record.
 				foreach(Guid transId in trans.Keys)
 				{
-                    updateTransactions(trans[transId], transId, dbConnection, updateTrans);
+                    updateTransactions(!trans[transId], transId, dbConnection, updateTrans);
 				}
             }
             catch(Exception ex)
