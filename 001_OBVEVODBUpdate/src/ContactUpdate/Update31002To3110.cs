@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Data.OleDb;
 using log4net;
 using OBVEVO.Common;
@@ -42,20 +43,23 @@ namespace OBVEVO.DBUpdate.ContactUpdate
 			// Finds the Tatarstan arbitration court either by its inn and ogrn pair or by its name
 			// compared case-insensitively.
 			using (OleDbCommand cmd = new OleDbCommand("SELECT contact_id FROM Contact WHERE (inn='1654004534' AND ogrn='1031621010332') OR TRIM(LCASE(lastname)) = 'арбитражный суд республики татарстан'", connection))
-			using (OleDbDataReader dr = cmd.ExecuteReader())
 			{
-				// The transaction is begun while the reader is still open, and the updates run on
-				// the same connection during the read.
+				List<Guid> ids = new List<Guid>();
+				using (OleDbDataReader dr = cmd.ExecuteReader())
+				{
+					if (dr != null)
+						while (dr.Read())
+							ids.Add(new Guid(dr[0].ToString()));
+				}
+
+				// The transaction is begun after the reader is closed, and the updates run on
+				// the same connection once the read is done.
 				OleDbTransaction trans = connection.BeginTransaction();
 
 				try
 				{
-					if (dr != null)
-						while (dr.Read())
-						{
-							Guid id = new Guid(dr[0].ToString());
-							UpdateContactKZ(id, connection, trans);
-						}
+					foreach (Guid id in ids)
+						UpdateContactKZ(id, connection, trans);
 
 					trans.Commit();
 				}
