@@ -108,6 +108,7 @@ namespace OBVEVO.DBUpdate.ContactUpdate
 		{
 			using (IDbCommand select = c.CreateCommand())
 			{
+				select.Transaction = t;
 				IDbDataAdapter selectAdapter = c.GetAdapter();
 				select.CommandText =
 					@"SELECT * FROM Worker WHERE contact_id is NULL
