@@ -196,15 +196,19 @@ public class RowStepTests
     {
         using (var db = new SchemaDatabase())
         {
-            Guid id = Guid.NewGuid();
+            Guid id = Guid.NewGuid(), noLink = Guid.NewGuid();
             db.Execute("INSERT INTO DeptorsDebt (ID, Summ, DebtStatus, has_request, analyse_data) VALUES (@p0, 700, 2, TRUE, " +
                        "'{\"краткоеОписание\":\"Долг\",\"ссылкаНаСправку\":\"http://a\",\"оценочнаяСтоимостьЗадолженности\":\"100\"}')", id);
+            // The program writes an analysis without a link as null.
+            db.Execute("INSERT INTO DeptorsDebt (ID, analyse_data) VALUES (@p0, " +
+                       "'{\"краткоеОписание\":\"Заём\",\"ссылкаНаСправку\":null,\"оценочнаяСтоимостьЗадолженности\":\"50\"}')", noLink);
 
             new DebtorDebtUpdateAnalyse3140to3150().Update(db.Connection, null);
 
             Assert.Equal(700m, db.Scalar("SELECT sum_debited FROM DeptorsDebt WHERE ID = @p0", id));
             Assert.Contains("\"IsSend\":true", (string)db.Scalar("SELECT debt_pretenzion FROM DeptorsDebt WHERE ID = @p0", id));
             Assert.Equal("Долг|100|http://a", db.Scalar("SELECT analyse_data || '|' || analyse_price || '|' || analyse_url FROM DeptorsDebt WHERE ID = @p0", id));
+            Assert.Equal("Заём|50|NULL", db.Scalar("SELECT analyse_data || '|' || analyse_price || '|' || coalesce(analyse_url, 'NULL') FROM DeptorsDebt WHERE ID = @p0", noLink));
         }
     }
 }

@@ -71,9 +71,9 @@ namespace OBVEVO.DBUpdate.DebtorDebtUpdate
                                     var deptorsDebt = serializer.Deserialize<Dictionary<string, object>>(value);
                                     if (deptorsDebt != null)
                                     {
-                                        string description = deptorsDebt["краткоеОписание"].ToString();
-                                        string link = deptorsDebt["ссылкаНаСправку"].ToString();
-                                        string price = deptorsDebt["оценочнаяСтоимостьЗадолженности"].ToString();
+                                        string description = deptorsDebt["краткоеОписание"]?.ToString();
+                                        string link = deptorsDebt["ссылкаНаСправку"]?.ToString();
+                                        string price = deptorsDebt["оценочнаяСтоимостьЗадолженности"]?.ToString();
 
                                         Guid deptorsDebtId = new Guid(dataReader[0].ToString());
                                         // Dictionary.Add throws on a duplicate ID. That holds only
@@ -110,9 +110,9 @@ namespace OBVEVO.DBUpdate.DebtorDebtUpdate
             {
                 var item = deptorsDebt[deptorsDebtId];
 
-                string description = item["краткоеОписание"].ToString();
-                string link = item["ссылкаНаСправку"].ToString();
-                string price = item["оценочнаяСтоимостьЗадолженности"].ToString();
+                string description = item["краткоеОписание"]?.ToString();
+                string link = item["ссылкаНаСправку"]?.ToString();
+                string price = item["оценочнаяСтоимостьЗадолженности"]?.ToString();
 
                 InsertToDb(deptorsDebtId, description, link, price, conn, updateTrans);
             }
