@@ -29,4 +29,19 @@ public class MendedStepTests
             Assert.Equal(2L, db.Scalar("SELECT count(*) FROM AccountTransaction"));
         }
     }
+
+    [Fact]
+    public void DebtorWithoutDependentsIsUpdatedToo()
+    {
+        using (var db = new SchemaDatabase())
+        {
+            Guid deptor = Guid.NewGuid();
+            db.Insert("Deptor", ("deptor_id", deptor), ("category", "Физическое лицо"), ("json", "{\"dependents\":null}"));
+
+            new DebtorInfoUpdate().Update(db.Connection, null);
+
+            Assert.Equal(true, db.Scalar("SELECT is_employable FROM Deptor"));
+            Assert.Equal("{\"dependents\":null}", db.Scalar("SELECT json FROM Deptor"));
+        }
+    }
 }

@@ -78,7 +78,7 @@ namespace OBVEVO.DBUpdate.DebtorUpdate
           var jsonObj = jss.Deserialize<Dictionary<string, object>>(json);
           if (jsonObj != null)
           {
-            if (jsonObj.ContainsKey("dependents"))
+            if (jsonObj.ContainsKey("dependents") && jsonObj["dependents"] != null)
             {
               // The serializer returns JSON arrays as ArrayList and objects as Dictionary<string,
               // object>; a dependent that is not an object makes the cast fail and aborts the
