@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 
 namespace OBVEVO.DBUpdate
 {
@@ -13,10 +14,10 @@ namespace OBVEVO.DBUpdate
                 // 0.0 default below.
                 if (dictionary.ContainsKey(key) && dictionary[key] != null && dictionary[key].ToString() != string.Empty)
                 {
-                    // The dot is swapped for a comma before parsing, so the result depends on the
-                    // current culture's decimal separator; any parse failure is caught and yields
-                    // 0.0.
-                    return Convert.ToDouble(dictionary[key].ToString().Replace(".", ","));
+                    // The comma is swapped for a dot and parsed with the invariant culture, so the
+                    // result does not depend on the current culture; any parse failure is caught
+                    // and yields 0.0.
+                    return Convert.ToDouble(dictionary[key].ToString().Replace(",", "."), CultureInfo.InvariantCulture);
                 }
             }
             catch (Exception)
