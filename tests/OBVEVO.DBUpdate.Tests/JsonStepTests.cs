@@ -57,20 +57,24 @@ public class JsonStepTests
     {
         using (var db = new SchemaDatabase("CREATE TABLE ItemList (item_id uuid PRIMARY KEY, is_personal boolean, json text)"))
         {
-            Guid item = Guid.NewGuid();
+            Guid item = Guid.NewGuid(), noMortgagee = Guid.NewGuid();
+            db.Execute("INSERT INTO ItemList VALUES (@p0, TRUE, @p1)", noMortgagee,
+                "{\"name\":\"Гараж\",\"agreement\":\"Договор 7\",\"mortgagee_report\":\"Отчёт 3\",\"mortgagee\":[]}");
             db.Execute("INSERT INTO ItemList VALUES (@p0, TRUE, @p1)", item,
                 "{\"name\":\"Квартира\",\"mortgageeId\":\"1\",\"agreement\":\"Договор 5\",\"mortgagee_report\":\"\"," +
                 "\"mortgagee\":[{\"name\":\"Банк\",\"inn\":\"7707083893\",\"address\":{\"City\":{\"text\":\"Москва\"},\"HouseNumber\":\"19\",\"text\":\"Москва, 19\"}}]}");
 
             new PersonalPropertyUpdateMortgagee32103To32200().Update(db.Connection, null);
 
-            var json = JObject.Parse((string)db.Scalar("SELECT json FROM ItemList"));
+            var json = JObject.Parse((string)db.Scalar("SELECT json FROM ItemList WHERE item_id = @p0", item));
             Assert.Equal(JTokenType.Object, json["mortgagee"].Type);
             Assert.Equal("Банк", (string)json["mortgagee"]["name"]);
             Assert.Equal("Договор 5", (string)json["mortgagee"]["agreement"]);
             Assert.Equal("Москва", (string)json["mortgagee"]["address"]["Город"]);
             Assert.Null(json["mortgageeId"]);
             Assert.Equal("Квартира", (string)json["name"]);
+            var empty = JObject.Parse((string)db.Scalar("SELECT json FROM ItemList WHERE item_id = @p0", noMortgagee))["mortgagee"];
+            Assert.Equal("Договор 7|Отчёт 3", (string)empty["agreement"] + "|" + (string)empty["report"]);
         }
     }
 }

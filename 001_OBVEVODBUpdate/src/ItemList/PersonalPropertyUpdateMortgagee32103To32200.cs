@@ -146,14 +146,14 @@ namespace OBVEVO.DBUpdate.ItemList
                         // mortgageeList null; the Count call then throws, and the catch below logs
                         // the record.
                         var mortgageeList = mortgageeObj as IEnumerable<object>;
-                        // An empty list still gets rewritten: "mortgagee" becomes a blank holder
-                        // whose fields are all empty strings, and the three old keys are dropped.
+                        // An empty list still gets rewritten: "mortgagee" becomes a holder that keeps
+                        // only the top-level agreement and report, and the three old keys are dropped.
                         if (mortgageeList.Count() == 0)
                         {
                             // Remove comes before Add because Dictionary.Add throws when the key
                             // already exists.
                             itemData.Remove("mortgagee");
-                            itemData.Add("mortgagee", new TieMortageeData());
+                            itemData.Add("mortgagee", new TieMortageeData { Agreement = newAgreement, Report = newReport });
                             itemData.Remove("mortgageeId");
                             itemData.Remove("agreement");
                             itemData.Remove("mortgagee_report");
