@@ -44,4 +44,22 @@ public class MendedStepTests
             Assert.Equal("{\"dependents\":null}", db.Scalar("SELECT json FROM Deptor"));
         }
     }
+
+    [Fact]
+    public void MortgageeListLeftByTheEarlierStepBecomesTheItemsMortgagee()
+    {
+        using (var db = new SchemaDatabase("CREATE TABLE ItemList (item_id uuid PRIMARY KEY, is_personal boolean, json text)"))
+        {
+            // The entry has no address and the item no report.
+            db.Execute("INSERT INTO ItemList VALUES (gen_random_uuid(), TRUE, @p0)",
+                "{\"name\":\"Квартира\",\"agreement\":\"Договор 5\",\"mortgagee\":[{\"name\":\"Банк\",\"inn\":\"7707083893\"}]}");
+
+            new PersonalPropertyUpdateMortgageeTo32301(db.Connection, null).Update();
+
+            var json = JObject.Parse((string)db.Scalar("SELECT json FROM ItemList"));
+            Assert.Equal("Банк", (string)json["mortgagee"]["name"]);
+            Assert.Equal("Договор 5", (string)json["mortgagee"]["agreement"]);
+            Assert.Equal("", (string)json["mortgagee"]["address"]["Город"]);
+        }
+    }
 }

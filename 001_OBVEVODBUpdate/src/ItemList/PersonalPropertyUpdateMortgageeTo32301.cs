@@ -147,10 +147,10 @@ namespace OBVEVO.DBUpdate.ItemList
             // Проверяем необходимость обновления данных о залогодержателе
             if (string.IsNullOrEmpty(item.ItemInfo)) return false;
 
-            // The regex matches the key only when each quote is preceded by a literal backslash,
-            // followed by a colon, optional whitespace and an opening bracket. Records whose text
-            // lacks that exact sequence are skipped before any JSON parsing is attempted.
-            string pattern = @"\\""mortgagee\\"":(\s)*\[";
+            // The regex matches the quoted key followed by a colon, optional whitespace and an
+            // opening bracket. Records whose text lacks that exact sequence are skipped before any
+            // JSON parsing is attempted.
+            string pattern = @"""mortgagee"":(\s)*\[";
             RegexOptions options = RegexOptions.Multiline;
             MatchCollection matches = Regex.Matches(item.ItemInfo, pattern, options);
 
@@ -269,7 +269,7 @@ namespace OBVEVO.DBUpdate.ItemList
 
             // A non-empty top-level report is taken to mean the address is already in the new
             // layout, so it is copied as is. Otherwise the address is rebuilt from the old element
-            // objects.
+            // objects when the old address is present.
             if (!string.IsNullOrEmpty(reportValue))
             {
                 // Адрес берем из исходных данных без изменений
@@ -285,7 +285,7 @@ namespace OBVEVO.DBUpdate.ItemList
                     newMortgagee.Address = JsonConvert.DeserializeObject<MortgageeAddress324>(jsonAddress);
                 }
             }
-            else
+            else if (oldMortgagee.Address != null)
             {
                 // Собираем адрес из элементов старого формата
                 var oldAddress = oldMortgagee.Address;
