@@ -623,8 +623,8 @@ namespace OBVEVO.DBUpdate.JsonUpdate
         }
 
         /// <summary>
-        /// Maps an old DebtBulletinType code to the new VoteType code. Bulletin1, Bulletin7 and any
-        /// other unlisted value fall to the simple bulletin, and so does an empty string.
+        /// Maps an old DebtBulletinType code to the new VoteType code. Bulletin1 and any other
+        /// unlisted value fall to the simple bulletin, and so does an empty string.
         /// </summary>
         private string ConvertToVotingItem(string value)
         {
@@ -644,6 +644,8 @@ namespace OBVEVO.DBUpdate.JsonUpdate
                         return CodeAndDescriptionAttribute.GetCode(VoteType.бюллетеньПоВключениюДопВопроса);
                     case DebtBulletinType.BulletinUser:
                         return CodeAndDescriptionAttribute.GetCode(VoteType.пользовательскийБюллетень);
+                    case DebtBulletinType.BulletinBuilder:
+                        return CodeAndDescriptionAttribute.GetCode(VoteType.бюллетень1ПростойЗастройщик);
                     default:
                         return CodeAndDescriptionAttribute.GetCode(VoteType.бюллетень1Простой);
                 }
@@ -763,7 +765,7 @@ namespace OBVEVO.DBUpdate.JsonUpdate
             if (rdr["contact_id"] != DBNull.Value) {
                 var contactId = new Guid (rdr["contact_id"].ToString ());
                 // When a contact is linked, the displayed name is replaced by what
-                // GetFullNameContact returns, which is the name of the contact's type.
+                // GetFullNameContact returns, which is the contact's full name.
                 full_name = GetFullNameContact (contactId);
             }
             
@@ -883,17 +885,15 @@ namespace OBVEVO.DBUpdate.JsonUpdate
             }
         }
         /// <summary>
-        /// Returns the name of the contact's type, or an empty string when the contact is not
+        /// Returns the contact's full name, or an empty string when the contact is not
         /// found.
         /// </summary>
         private string GetFullNameContact (Guid contactId)
         {
             try {
-                IDbCommand sqlSelectCommand = DBUpdateFactory.CreateDbCommand(@"SELECT CT.name AS ContactTypeName FROM (Contact C INNER JOIN ContactType CT ON C.type_id=CT.type_id) WHERE C.contact_id=@contact_id", DB.g_Connection);
-                sqlSelectCommand.AddParameterWithValue("@contact_id", DBCommon.DBValue(contactId), DbType.Guid);
-                object objName = sqlSelectCommand.ExecuteScalar();
-                if (objName != null)
-                    return objName.ToString();
+                var contactDs = ContactBO.GetById(contactId, null);
+                if (contactDs != null && contactDs.Contact.Count > 0)
+                    return contactDs.Contact[0].ContactFullName;
                 return string.Empty;
             } catch (Exception e) {
                 Console.WriteLine("Ошибка с контрагентом: " + contactId.ToString());
@@ -1023,8 +1023,10 @@ namespace OBVEVO.DBUpdate.JsonUpdate
                 правоГолоса = false,
                 реквизитыДокумента = string.Empty,
                 паспортныеДанные = ConvertPassport (string.Empty),
-                требованияСумма = 0d,
-                залоговаяСумма = false,
+                требованияСумма = new {
+                    залоговаяСумма = (decimal?)null,
+                    неЗалоговаяСумма = (decimal?)null,
+                },
                 физЛицо = false
             };
         }
