@@ -33,6 +33,7 @@ namespace OBVEVO.DBUpdate.JsonUpdate
             using (var command = connection.CreateCommand())
             {
                 command.CommandText = "SELECT * FROM PersonalItem";
+                var updates = new List<KeyValuePair<Guid, string>>();
                 using (var reader = command.ExecuteReader())
                 {
                     while (reader.Read())
@@ -43,9 +44,11 @@ namespace OBVEVO.DBUpdate.JsonUpdate
 
                         newDataDs["Data"] = UpdateData((IDictionary<string, object>)newDataDs["Data"],
                             (IDictionary<string, object>)jsonSerializer_.DeserializeObject(reader["json"].ToString()), connection);
-                        Update(new Guid(reader["item_id"].ToString()), jsonSerializer_.Serialize(newDataDs), connection);
+                        updates.Add(new KeyValuePair<Guid, string>(new Guid(reader["item_id"].ToString()), jsonSerializer_.Serialize(newDataDs)));
                     }
                 }
+                foreach (var update in updates)
+                    Update(update.Key, update.Value, connection);
             }
         }
 
