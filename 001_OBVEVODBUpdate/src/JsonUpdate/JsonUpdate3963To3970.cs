@@ -57,6 +57,7 @@ namespace OBVEVO.DBUpdate.JsonUpdate
                         var newItems = oldDataGroup["NewGroup"];
 
                         int groupCount = ((IList<object>) oldGroups).Count;
+                        var movedItems = new HashSet<object>();
 
                         foreach (object gr in   (IList<object>)newGroups)
                         {
@@ -104,7 +105,7 @@ namespace OBVEVO.DBUpdate.JsonUpdate
                                     // The item's "group" is stored as a string, so it is parsed
                                     // before being compared with the numeric group index.
                                     var grInt = int.Parse((string) itms["group"]);
-                                    if (grInt == (int) newGroup["index"])
+                                    if (grInt == (int) newGroup["index"] && movedItems.Add(obj))
                                     {
                                         if (index != 0)
                                         {
