@@ -206,7 +206,8 @@ namespace OBVEVO.DBUpdate.MailUpdate
                         {
                                 //значит это письмо с объявленной ценностью
                             case EnumMailRegistryResult.DeclaringAmount:
-                                // Registries where every letter has a declared value are set to
+                            case EnumMailRegistryResult.Combined:
+                                // Registries where any letter has a declared value are set to
                                 // cashless payment.
                                 row.type_payment = CASHLESS;
                                 break;
@@ -214,8 +215,7 @@ namespace OBVEVO.DBUpdate.MailUpdate
                                 //значит это письмо без объявленной ценности
                             case EnumMailRegistryResult.WithoutDeclaring:
                                 // Registries where no letter has a declared value are set to
-                                // franking. Combined registries match no case and keep a null
-                                // type_payment.
+                                // franking.
                                 row.type_payment = FRANKING;
                                 break;
                         }
