@@ -221,8 +221,9 @@ namespace OBVEVO.DBUpdate.MailUpdate
             var sbNull = new StringBuilder();
             sbNull.Append("Документы ");
             sbNull.AppendFormat("{0} ", manager.lastname);
-            // Indexing the first character throws when firstname is empty.
-            sbNull.Append(manager.firstname[0]);
+            // The first initial is added only when firstname is not empty.
+            if (!manager.IsfirstnameNull() && !String.IsNullOrEmpty(manager.firstname))
+                sbNull.Append(manager.firstname[0]);
             if (!manager.IsmiddlenameNull() && !String.IsNullOrEmpty(manager.middlename))
             {
                 sbNull.Append(manager.middlename[0]);
