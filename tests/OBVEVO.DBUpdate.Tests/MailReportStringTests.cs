@@ -42,6 +42,19 @@ public class MailReportStringTests : IDisposable
         Assert.EndsWith("получен ответ от ООО \"Ромашка\", который содержит следующие сведения: имущества нет", answer.report_string);
     }
 
+    [Fact]
+    public void RequestsWithoutASenderGetTheirSentenceWithoutIt()
+    {
+        Guid other = Guid.NewGuid(), transport = Guid.NewGuid();
+        _db.Insert("MailOut", ("mail_id", other), ("manproc_id", _manProcId), ("type_request", 0), ("document_name", "Запрос о судимости"));
+        _db.Insert("MailOut", ("mail_id", transport), ("manproc_id", _manProcId), ("type_request", 2), ("document_name", "Запрос"));
+
+        new MailUpdateReportString().Update(DB.g_Connection, "3.99.1");
+
+        Assert.Equal("Направлен Запрос о судимости", MailOutBO.GetById(other).MailOut[0].report_string);
+        Assert.Equal("Направлен запрос об имеющемся имуществе должника", MailOutBO.GetById(transport).MailOut[0].report_string);
+    }
+
     public void Dispose()
     {
         DB.g_Connection?.Dispose();

@@ -252,10 +252,10 @@ namespace OBVEVO.DBUpdate.MailUpdate
                 }
                 else
                 {
-                    // This branch keeps a trailing "</td>" inside the sentence.
+                    // This branch names the head of the debtor from the sender.
                     includeReport =
                         string.Format(
-                            "{0} направлен запрос об имеющемся имуществе должника руководителю должника {1}</td>",
+                            "{0} направлен запрос об имеющемся имуществе должника руководителю должника {1}",
                             !mail.Issend_dateNull() ? mail.send_date.ToShortDateString() : String.Empty,
                             DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.Nominative)).Trim();
                 }
@@ -349,16 +349,15 @@ namespace OBVEVO.DBUpdate.MailUpdate
                         reportString += "о";
                     }
                     reportString += " " + mail.document_name;
-                    // mail.sender is read without a null check; a null sender makes the typed row
-                    // throw here.
-                    if (!string.IsNullOrEmpty(mail.sender.Trim()))
+                    // The "в ..." part is added only when the sender is present and not blank.
+                    if (!mail.IssenderNull() && !string.IsNullOrEmpty(mail.sender.Trim()))
                     {
                         reportString += string.Format(" в {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
                     }
                     break;
                 default:
                     reportString = "Направлен запрос об имеющемся имуществе должника";
-                    if (!string.IsNullOrEmpty(mail.sender.Trim()))
+                    if (!mail.IssenderNull() && !string.IsNullOrEmpty(mail.sender.Trim()))
                     {
                         reportString += string.Format(" в {0}", DeclensionUtils.GetTextToPadezh(mail.sender, Padezh.PrepositionalNoPreposition));
                     }
