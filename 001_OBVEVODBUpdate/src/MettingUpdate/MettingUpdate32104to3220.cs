@@ -78,7 +78,7 @@ namespace OBVEVO.DBUpdate.MettingUpdate
 				UpdateAssemblies(assemblyDS);
         }
         /// <summary>
-        /// The update command has no Transaction assigned here, unlike the select command.
+        /// The update command runs in the same transaction as the select command.
         /// </summary>
         private void UpdateAssemblies(AssemblyDS assemblyDS)
         {
@@ -117,6 +117,7 @@ namespace OBVEVO.DBUpdate.MettingUpdate
         private IDbCommand CreateUpdateAssemblyCommand()
         {
             IDbCommand cmd = connection.CreateCommand();
+            cmd.Transaction = transaction;
             cmd.CommandText = "UPDATE Assembly SET " +
                 "json = @json " +
                 "WHERE assembly_id = @assembly_id";
