@@ -100,9 +100,10 @@ namespace OBVEVO.DBUpdate
         /// <returns></returns>
         private static DocumentGroupValuesDS GetDocumentGroupValuesAll(IDbConnection conn, IDbTransaction tr)
         {
-            // Inner joins limit the rows to links whose document, group, ActionDocument row and
-            // ActionList row all exist. Repeated document ids across actions give repeated rows.
-            string strSql = "SELECT DG.document_id, DG.documentgroup_id, AD.procedure_id AS procedure_id, AD.action_id AS action_id, D.name AS documentname, D.custom AS customdoc, A.name AS actionname, D.extend AS extend, D.template AS template, D.description AS docdescription, D.excluded as excluded, D.ref_document_id as ref_document_id, AD.custom AS customactiondoc, G.name AS groupname, A.priority AS actionpriority FROM DocumentGroupValues As DG, Document AS D, DocumentGroup AS G, ActionDocument AS AD, ActionList AS A WHERE DG.document_id=D.document_id AND DG.document_id=AD.document_id AND DG.documentgroup_id=G.documentgroup_id AND A.action_id = AD.action_id "; 
+            // Inner joins limit the rows to links whose document and group exist; ActionDocument and
+            // ActionList are outer-joined so links without them are kept. Repeated document ids across actions give repeated rows.
+            // The joins are nested in parentheses, as MS Access requires.
+            string strSql = "SELECT DG.document_id, DG.documentgroup_id, AD.procedure_id AS procedure_id, AD.action_id AS action_id, D.name AS documentname, D.custom AS customdoc, A.name AS actionname, D.extend AS extend, D.template AS template, D.description AS docdescription, D.excluded as excluded, D.ref_document_id as ref_document_id, AD.custom AS customactiondoc, G.name AS groupname, A.priority AS actionpriority FROM (((DocumentGroupValues As DG INNER JOIN Document AS D ON DG.document_id=D.document_id) INNER JOIN DocumentGroup AS G ON DG.documentgroup_id=G.documentgroup_id) LEFT OUTER JOIN ActionDocument AS AD ON DG.document_id=AD.document_id) LEFT OUTER JOIN ActionList AS A ON A.action_id = AD.action_id "; 
             try
             {
                 using (IDbCommand cmd = conn.CreateCommand())

@@ -62,4 +62,22 @@ public class MendedStepTests
             Assert.Equal("", (string)json["mortgagee"]["address"]["Город"]);
         }
     }
+
+    [Fact]
+    public void DocumentLinkedToNoActionMovesToItsNewGroup()
+    {
+        using (var db = new SchemaDatabase())
+        {
+            Guid document = new Guid("0000293D-0000-0000-0000-000000000000"), oldGroup = new Guid("00000011-0000-0000-0000-000000000000"),
+                newGroup = new Guid("0000000B-0000-0000-0000-000000000000");
+            db.Insert("Document", ("document_id", document), ("name", "Документ о выбытии оборудования"));
+            db.Insert("DocumentGroup", ("documentgroup_id", oldGroup), ("name", "Прочие"));
+            db.Insert("DocumentGroup", ("documentgroup_id", newGroup), ("name", "Имущество"));
+            db.Insert("DocumentGroupValues", ("document_id", document), ("documentgroup_id", oldGroup));
+
+            new Update31301To31302().Update(db.Connection, null);
+
+            Assert.Equal(newGroup, db.Scalar("SELECT documentgroup_id FROM DocumentGroupValues WHERE document_id = @p0", document));
+        }
+    }
 }
