@@ -157,13 +157,13 @@ namespace GARTARO.MoveProcedure.RItoUD.BO
             if (month > 0)
                 DFrom = DFrom.AddMonths(month * isBefore);
             // In working-day mode the result comes only from the work calendar, counted from
-            // startDate.
+            // the month-shifted date.
             if (workDays)
             {
                 if (isBefore < 0)
-                    DFrom = calend.GetFirstWorkDateForPeriod(startDate, days * isBefore);
+                    DFrom = calend.GetFirstWorkDateForPeriod(DFrom, days * isBefore);
                 else
-                    DFrom = calend.GetLastWorkDateForPeriod(startDate, days);
+                    DFrom = calend.GetLastWorkDateForPeriod(DFrom, days);
                 return DFrom;
             }
             return DFrom.AddDays(days * isBefore);
