@@ -287,7 +287,7 @@ namespace GARTARO.MoveProcedure.RItoUD.BO
                 {
                     RIFolderMoveFail?.Invoke("При переносе документов произошла ошибка." + System.Environment.NewLine + "Файлы с документами не будут перенесены в архив.");
                 }
-                else if (ex is System.Security.SecurityException)
+                else if (ex is System.Security.SecurityException || ex is UnauthorizedAccessException)
                 {
                     // Path.Combine with a single argument returns that argument unchanged.
                     RIFolderMoveFail?.Invoke($"Не удается переместить в архив '{Path.Combine(riFolderName)}'."+ System.Environment.NewLine + "Нехватает прав у пользователя, обратитесь к системному администратору.");
@@ -814,7 +814,7 @@ namespace GARTARO.MoveProcedure.RItoUD.BO
                     if (jsonData.ContainsKey("участники"))
                     {
                         // Each representative gets one new id across all meetings. A
-                        // representative already mapped by an earlier meeting keeps its old id in
+                        // representative already mapped earlier reuses that new id in
                         // this meeting's JSON.
                         var representatives =
                             ((JObject)jsonData["участники"])["представители"] as JArray;
@@ -825,12 +825,11 @@ namespace GARTARO.MoveProcedure.RItoUD.BO
                                 if (representative.ContainsKey("id")
                                     && representative["id"] != null
                                     && Guid.TryParse(representative["id"].ToString(), out Guid representativeId)
-                                    && !newRepresentativesByOld.ContainsKey(representativeId)
                                 )
                                 {
-                                    var newRepresentativeId = Guid.NewGuid();
-                                    representative["id"] = newRepresentativeId;
-                                    newRepresentativesByOld.Add(representativeId, newRepresentativeId);
+                                    if (!newRepresentativesByOld.ContainsKey(representativeId))
+                                        newRepresentativesByOld.Add(representativeId, Guid.NewGuid());
+                                    representative["id"] = newRepresentativesByOld[representativeId];
                                 }
                     }
 
@@ -843,12 +842,11 @@ namespace GARTARO.MoveProcedure.RItoUD.BO
                                 if (representative.ContainsKey("id")
                                     && representative["id"] != null
                                     && Guid.TryParse(representative["id"].ToString(), out Guid representativeId)
-                                    && !newRepresentativesByOld.ContainsKey(representativeId)
                                 )
                                 {
-                                    var newRepresentativeId = Guid.NewGuid();
-                                    representative["id"] = newRepresentativeId;
-                                    newRepresentativesByOld.Add(representativeId, newRepresentativeId);
+                                    if (!newRepresentativesByOld.ContainsKey(representativeId))
+                                        newRepresentativesByOld.Add(representativeId, Guid.NewGuid());
+                                    representative["id"] = newRepresentativesByOld[representativeId];
                                 }
                     }
 
