@@ -43,6 +43,21 @@ public class MoveRItoUDLinksTests : IClassFixture<SchemaDatabase>
         Assert.Equal(copy, (string)json["уведомления"]["представители"][0]["id"]);
     }
 
+    [Fact]
+    public void A_transaction_linked_to_a_third_party_debt_points_at_the_debt_s_copy()
+    {
+        var ud = Move(ri =>
+        {
+            Guid debt = Guid.NewGuid(), account = Guid.NewGuid();
+            _db.Insert("DeptorsDebt", ("ID", debt), ("manproc_id", ri), ("DebitorName", "ООО Дебитор"));
+            _db.Insert("Account", ("account_id", account), ("manproc_id", ri), ("account_name", "Основной"));
+            _db.Insert("AccountTransaction", ("transaction_id", Guid.NewGuid()), ("account_id", account), ("debtor_debt_id", debt));
+        });
+
+        Assert.Equal(_db.Scalar("SELECT ID FROM DeptorsDebt WHERE manproc_id = @p0", ud),
+            _db.Scalar("SELECT T.debtor_debt_id FROM AccountTransaction T JOIN Account A ON A.account_id = T.account_id WHERE A.manproc_id = @p0", ud));
+    }
+
     /// <summary>Moves a new RI procedure that <paramref name="fill"/> fills; returns the new UD procedure's id.</summary>
     Guid Move(Action<Guid> fill, DateTime? start = null)
     {

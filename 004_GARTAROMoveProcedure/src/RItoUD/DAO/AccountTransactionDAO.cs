@@ -68,6 +68,10 @@ namespace GARTARO.MoveProcedure.RItoUD.DAO
                         result.SaleDebtorDebtId = reader.GetGuid(i);
                         break;
 
+                    case "debtor_debt_id":
+                        result.DebtorDebtId = reader.GetGuid(i);
+                        break;
+
                     case "has_pinned_file":
                         result.HasPinnedFile = reader.GetBoolean(i);
                         break;
@@ -202,8 +206,8 @@ WHERE transaction_id = @old_transaction_id";
                     cmd.AddParameterWithValue("@cur_claim_id", DbType.Guid, DBCommandsHelper.DbValue(info.ClaimId));
                     cmd.AddParameterWithValue("@sale_item_id", DbType.Guid, DBCommandsHelper.DbValue(info.SaleItemId));
                     cmd.AddParameterWithValue("@sale_debtor_debt_id", DbType.Guid, DBCommandsHelper.DbValue(info.SaleDebtorDebtId));
-                    // DebtorDebtId is never filled by GetModelFromReader, so for a model read
-                    // there it writes null.
+                    // DebtorDebtId is filled by GetModelFromReader from the debtor_debt_id column,
+                    // so a model read there keeps its stored link.
                     cmd.AddParameterWithValue("@debtor_debt_id", DbType.Guid, DBCommandsHelper.DbValue(info.DebtorDebtId));
                     cmd.AddParameterWithValue("@transaction_id", DbType.Guid, info.Id);
 
