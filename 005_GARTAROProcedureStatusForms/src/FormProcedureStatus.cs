@@ -136,9 +136,9 @@ namespace GARTARO.ProcedureStatus.Forms
 
 		private void InvokeScriptLocal(string script, params object[] args)
 		{
-			// Each argument is sent as a single-quoted string, so the script receives text even
-			// for numbers, with no escaping of quotes inside values.
-			var args1 = "'" + string.Join("', '", Array.ConvertAll(args, t => t.ToString())) + "'";
+			// Each argument is sent as an escaped string literal, so the script receives text even
+			// for numbers.
+			var args1 = string.Join(", ", Array.ConvertAll(args, t => JsonConvert.SerializeObject(t.ToString())));
 			var script1 = string.Format("{0}({1});", script, args1);
 
 			if (ucWebView2.IsHandleCreated)
