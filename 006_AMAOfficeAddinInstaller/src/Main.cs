@@ -215,7 +215,7 @@ namespace AMAOfficeAddinInstaller
                 // shown. It is never closed here and stays open until the process exits.
                 if (!silentMode)
                 {
-                    writer = new ProgressDialogMessageWriter();
+                    _writer = writer = new ProgressDialogMessageWriter();
                     writer.Title = @"Вывод справки по программе";
                     writer.ShowDialog();
                 }
