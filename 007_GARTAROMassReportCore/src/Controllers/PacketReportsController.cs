@@ -199,6 +199,8 @@ namespace GARTARO.MassReport.Core.Controllers
                                 reportPdfPath = GetFileNewNameByIndex(reportPdfPath);
 
                             _bridge.ConvertReportToPdf(backupTempFilePath, reportPdfPath, wordApp);
+                            File.SetAttributes(backupTempFilePath, FileAttributes.Normal);
+                            File.Delete(backupTempFilePath);
                         }
                         catch (Exception e)
                         {
