@@ -341,8 +341,8 @@ public class ReportSentCreditorsController : IReportSentCreditorsController, IDi
         }
         catch (Exception ex)
         {
-            // The temporary copy is removed only on this path; the early return paths above do not
-            // delete it.
+            // The temporary copy is removed here and again in the finally block, which covers the
+            // early return paths above.
             if(File.Exists(tempFilePath)) File.Delete(tempFilePath);
             _log.Error("Произошла ошибка при отправке отчета по процедуре " + debtorProcedureName + " кредиторам", ex);
             _sendingErrorsBuilder.AppendLine("Ошибка при отправке по процедуре " + debtorProcedureName + ": системная ошибка");
@@ -350,6 +350,10 @@ public class ReportSentCreditorsController : IReportSentCreditorsController, IDi
             // Rethrown so SentAllReportsToCreditors can log the report and move on to the next
             // one.
             throw;
+        }
+        finally
+        {
+            if (File.Exists(tempFilePath)) File.Delete(tempFilePath);
         }
         return result;
     }
