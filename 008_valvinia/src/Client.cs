@@ -503,6 +503,16 @@ namespace valvinia
 				}
 				
 				var ContentLengString = response.Headers[HttpResponseHeader.ContentLength];
+				if (string.IsNullOrEmpty(ContentLengString))
+				{
+					using (var ms = new MemoryStream())
+					{
+						byte[] buf = new byte[8192];
+						int n;
+						while ((n = readStream.Read(buf, 0, buf.Length)) > 0) ms.Write(buf, 0, n);
+						return ms.ToArray();
+					}
+				}
 				var ContentLength = Int32.Parse(ContentLengString);
 								
 				byte[] res = new byte[ContentLength];
