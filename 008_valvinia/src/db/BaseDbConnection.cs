@@ -39,9 +39,10 @@ namespace valvinia.db
         {
             if (null == m_connection)
             {
-                m_connection = CreateConnection();
-                m_connection.Open();
-                OnOpen(m_connection);
+                var con = CreateConnection();
+                con.Open();
+                OnOpen(con);
+                m_connection = con;
             }
             return m_connection;
         }
