@@ -264,8 +264,11 @@ namespace GARTARO.PacketRequest.Forms
         {
             if (View is Form form)
             {
-                form.Cursor = Cursors.Default;
-                form.Enabled = true;
+                form.Invoke(new Action(() =>
+                {
+                    form.Cursor = Cursors.Default;
+                    form.Enabled = true;
+                }));
             }
         }
 
