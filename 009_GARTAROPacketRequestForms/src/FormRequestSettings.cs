@@ -76,7 +76,10 @@ namespace GARTARO.PacketRequest.Forms
 			});
 			run.ContinueWith(delegate(Task t)
 			{
-				AllowFormActions(enable: true);
+				if (!IsDisposed)
+				{
+					BeginInvoke((Action)delegate { AllowFormActions(enable: true); });
+				}
 				if (!t.IsFaulted)
 				{
 					// The task's Id is the correlation token the page got back from this method.
