@@ -76,15 +76,21 @@ namespace GARTARO.PacketRequest.Forms
         public string GetKO(string personData)
         {
             DisableForm();
-            SendGenerationLog("Запрашиваем информацию о контролирующих органах...");
-            var result = _controller.GetKO(personData);
-            // Failure is judged only by whether the returned text contains this word, and the
-            // result is handed back either way.
-            if (result.Contains("Ошибка")) SendGenerationLog("Что-то пошло не так... Попробуйте ещё раз");
-            else SendGenerationLog("Успешно!");
-            EnableForm();
+            try
+            {
+                SendGenerationLog("Запрашиваем информацию о контролирующих органах...");
+                var result = _controller.GetKO(personData);
+                // Failure is judged by a missing result or by whether the returned text contains
+                // this word, and the result is handed back either way.
+                if (result == null || result.Contains("Ошибка")) SendGenerationLog("Что-то пошло не так... Попробуйте ещё раз");
+                else SendGenerationLog("Успешно!");
 
-            return result;
+                return result;
+            }
+            finally
+            {
+                EnableForm();
+            }
         }
 
         public void CreateRegulationContact(string orgInfoJson, string requestType, bool sendAllowed = true)
@@ -252,10 +258,11 @@ namespace GARTARO.PacketRequest.Forms
 
             result.ContinueWith(t =>
             {
-                // On failure the page is never called back, so a caller waiting on this task id
-                // gets no answer.
+                // On failure the page is called back through fail, so a caller waiting on this
+                // task id gets an answer.
                 if (t.IsFaulted)
                 {
+                    View.InvokeScript("window.externalObj.fail", taskId.ToString(), t.Exception.Message);
                     _log.Error("Произошла ошибка при обновлении паспортных данных супруга. ", t.Exception);
                 }
                 else
