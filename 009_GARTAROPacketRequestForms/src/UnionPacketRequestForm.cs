@@ -111,10 +111,12 @@ namespace GARTARO.PacketRequest.Forms
         {
             if (IsDisposed) return;
 
-            // Calls made on the UI thread do nothing here. Only calls from other threads reach the
-            // page, and every caller in this program calls from task continuations.
+            // Calls from other threads are marshalled to the UI thread. Calls made on the UI thread
+            // reach the page directly.
             if (InvokeRequired)
                 Invoke(new InvokeScriptDelegate(InvokeScriptLocal), new object[] { script, args });
+            else
+                InvokeScriptLocal(script, args);
         }
 
         private void InvokeScriptLocal(string script, params object[] args)
