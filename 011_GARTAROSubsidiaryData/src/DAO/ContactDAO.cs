@@ -293,7 +293,7 @@ namespace GARTARO.Subsidiary.Data.DAO
             // String concatenation differs by engine: || on PostgreSQL, & with a quoted space on
             // the other engine. The column alias fio is what the outer WHERE and @fio refer to.
             if (DBCommandsHelper.IsPostgresql(_conn))
-                sqlCmd.Append("FROM (SELECT lastname || ' ' || firstname || ' ' || middlename as fio, ");
+                sqlCmd.Append("FROM (SELECT COALESCE(lastname, '') || ' ' || COALESCE(firstname, '') || ' ' || COALESCE(middlename, '') as fio, ");
             else
                 sqlCmd.Append("FROM (SELECT lastname & \" \" & firstname & \" \" & middlename as fio, ");
 

@@ -1,0 +1,24 @@
+using System;
+using GARTARO.Subsidiary.Data.BO;
+using GARTARO.Subsidiary.Data;
+using Xunit;
+
+/// <summary>The search for a person among the contacts (the control person form's lookup by name).</summary>
+public class ContactSearchTests : IClassFixture<SchemaDatabase>
+{
+    readonly SchemaDatabase _db;
+
+    public ContactSearchTests(SchemaDatabase db) { _db = db; }
+
+    [Fact]
+    public void A_person_without_a_middle_name_is_found_by_name()
+    {
+        using (var conn = _db.Open())
+        {
+            var bo = new ControlPersonBO(conn, Guid.NewGuid());
+            bo.AddContact(new ContactInfo { Lastname = "Смирнов", Firstname = "Олег", IsPhysical = true });
+
+            Assert.Equal("Олег", Assert.Single(bo.FindPhysicalContactsByName("смирнов олег")).Firstname);
+        }
+    }
+}
