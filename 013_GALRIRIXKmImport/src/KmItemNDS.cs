@@ -12,13 +12,13 @@ namespace GALRIRIX.KmImport
         #region IKmItem Members
 
         /// <summary>
-        /// Reports WorkInProcess even though typeKM has an NDS member.
+        /// Reports the NDS type.
         /// </summary>
         public override typeKM TypeKM
         {
 	        get
 	        {
-		        return typeKM.WorkInProcess;
+		        return typeKM.NDS;
 	        }
         }
 
