@@ -103,11 +103,12 @@ namespace GALRIRIX.KmImport
 			if (_itogi.GetAccount(GroupIndex, "01"))
 			{
 				oKmItem.PriceBalance = _itogi.FDB();
+				oKmItem.EndCost = oKmItem.PriceBalance;
 				
 				if (_itogi.GetAccount(GroupIndex, "02"))
 				{
 					// Depreciation is a credit balance on 02. For a cost of 1000 and depreciation
-					// of 300, EndCost is 700. Without an 02 balance, EndCost stays 0.
+					// of 300, EndCost is 700. Without an 02 balance, EndCost equals the cost.
 					double m_DepreciationCost = _itogi.FCB();
 					oKmItem.EndCost = oKmItem.PriceBalance - m_DepreciationCost;
 				}
