@@ -64,7 +64,7 @@ namespace GALRIRIX.KmImport
         protected virtual bool GetNextSubconto(IReference SubcontoReference)
         {
             while (_itogi.GetSubconto(1))
-                if (!SubcontoReference.IsGroup() && SubcontoReference.FindByCode(_itogi.Subconto().Code, 0))
+                if (SubcontoReference.FindByCode(_itogi.Subconto().Code, 0) && !SubcontoReference.IsGroup())
                     return true;
             return false;
         }
