@@ -67,8 +67,8 @@ namespace GARTARO.PersonalProperty.Data.DbParamExtensions
             {
                 var p = prm as NpgsqlParameter;
                 p.NpgsqlDbType = NpgsqlDbType.Numeric;
-                p.Precision = 4;
-                p.Scale = 19;
+                p.Precision = 19;
+                p.Scale = 4;
             }
             else
                 prm.DbType = prmType;
