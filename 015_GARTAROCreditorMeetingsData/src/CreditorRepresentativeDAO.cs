@@ -107,6 +107,7 @@ namespace GARTARO.CreditorMeetings.Data
             cmdText.Append("debtor_id, ");
             cmdText.Append("creditor_contact_id, ");
             cmdText.Append("name, ");
+            cmdText.Append("status, ");
             cmdText.Append("document ");
             cmdText.Append("FROM AssemblyRepresentative ");
             cmdText.Append("WHERE debtor_id = @debtor_id");
@@ -152,6 +153,7 @@ namespace GARTARO.CreditorMeetings.Data
             cmdText.Append("debtor_id, ");
             cmdText.Append("creditor_contact_id, ");
             cmdText.Append("name, ");
+            cmdText.Append("status, ");
             cmdText.Append("document ");
             cmdText.Append("FROM AssemblyRepresentative ");
             cmdText.Append("WHERE debtor_id = @debtor_id AND creditor_contact_id = @creditor_contact_id");
@@ -198,6 +200,7 @@ namespace GARTARO.CreditorMeetings.Data
             cmdText.Append("debtor_id, ");
             cmdText.Append("creditor_contact_id, ");
             cmdText.Append("name, ");
+            cmdText.Append("status, ");
             cmdText.Append("document ");
             cmdText.Append("FROM AssemblyRepresentative ");
             cmdText.Append("WHERE manproc_id = @manproc_id");
@@ -243,6 +246,7 @@ namespace GARTARO.CreditorMeetings.Data
             cmdText.Append("debtor_id, ");
             cmdText.Append("creditor_contact_id, ");
             cmdText.Append("name, ");
+            cmdText.Append("status, ");
             cmdText.Append("document ");
             cmdText.Append("FROM AssemblyRepresentative ");
             cmdText.Append("WHERE manproc_id = @manproc_id AND creditor_contact_id = @creditor_contact_id");
