@@ -25,18 +25,17 @@ namespace GARTARO.CreditorMeetings.Data
         }
 
         /// <summary>
-        /// Copies every field back onto the row. Guid.Empty and placeholder text are written as
-        /// they are, not turned back into null, so reading a row and writing it back can replace a
-        /// null with a value.
+        /// Copies every field back onto the row. Guid.Empty and placeholder text are turned back
+        /// into null, so reading a row and writing it back keeps its nulls.
         /// </summary>
         public static void Map(this DataSet.CreditorRepresentativeDS.AssemblyRepresentativeRow row, CreditorRepresentative cr)
         {
             row.repr_id = cr.Id;
             row.manproc_id = cr.ManProcId;
-            row.debtor_id = cr.DebtorId;
-            row.creditor_contact_id = cr.CreditorContactId;
-            row.name = cr.FullName;
-            row.document = cr.Document;
+            if (cr.DebtorId == Guid.Empty) row.Setdebtor_idNull(); else row.debtor_id = cr.DebtorId;
+            if (cr.CreditorContactId == Guid.Empty) row.Setcreditor_contact_idNull(); else row.creditor_contact_id = cr.CreditorContactId;
+            if (cr.FullName == null || cr.FullName == "ФИО представителя не указано") row.SetnameNull(); else row.name = cr.FullName;
+            if (cr.Document == null || cr.Document == "Реквизиты документа не указаны") row.SetdocumentNull(); else row.document = cr.Document;
             row.status = cr.Status;
         }
     }
