@@ -74,8 +74,8 @@ namespace GARTARO.CreditorMeetings.Data.DbParamExtensions
             {
                 NpgsqlParameter npgSqlParameter = prm as NpgsqlParameter;
                 npgSqlParameter.NpgsqlDbType = NpgsqlDbType.Numeric;
-                npgSqlParameter.Precision = 4;
-                npgSqlParameter.Scale = 19;
+                npgSqlParameter.Precision = 19;
+                npgSqlParameter.Scale = 4;
             }
             else
             {
