@@ -473,6 +473,7 @@ namespace GALRIRIX.Merger
 		/// </summary>
 		protected virtual void linkEdit_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
 		{
+			if( grid.CurrentCell == null ) return;
 			DataRow row = (DataRow)grid.CurrentCell.ParentRow;
 			FieldValues fv = (FieldValues)m_Fields.Fields[row.Index];
 			ResolveValues( fv);			
