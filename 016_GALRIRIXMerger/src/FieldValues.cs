@@ -35,10 +35,11 @@ namespace GALRIRIX.Merger
 
 		public bool DefaultMerge()
 		{
-			// The longer value wins, and New wins ties and cases where Old is null or empty.
+			// The longer value wins, and New wins cases where Old is null or empty; different values
+			// of equal length are not chosen here and false is returned.
 			// Example: Old "Ivanov", New "Ivanov I." gives New; Old "Ivanov I.", New "Ivanov"
 			// gives Old.
-			if(Old == null || New != null && New.Length >= Old.Length || New == Old || Old == "")
+			if(Old == null || New != null && New.Length > Old.Length || New == Old || Old == "")
 			{
 				Merged = New;
 				return true;
