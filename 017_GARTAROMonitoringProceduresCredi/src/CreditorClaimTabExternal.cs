@@ -91,7 +91,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
             task.ContinueWith(t => BrowserCallback(t));
             return task.Id.ToString();
         }
-        private void BrowserCallback(Task<string> t) => BrowserCallback(t, t.Result);
+        private void BrowserCallback(Task<string> t) => BrowserCallback(t, t.Status == TaskStatus.RanToCompletion ? t.Result : string.Empty);
         private void BrowserCallback(Task t) => BrowserCallback(t, string.Empty);
 
         /// <summary>
@@ -122,11 +122,12 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim
             (
                 () =>
                 {
-                    QueryModel = JsonConvert.DeserializeObject<QueryInfo>(json);
-                    UpdateFilterBySettings();
-                    QueryModel.ItemsTotalCount = CreditorClaimTabController.GetItemsTotalCountByFilter(QueryModel);
-                    QueryModel.TabItems = CreditorClaimTabController.GetDataByFilter(QueryModel);
-                    return JsonConvert.SerializeObject(QueryModel);
+                    var query = JsonConvert.DeserializeObject<QueryInfo>(json);
+                    query.FilterModel.Merge<CreditorClaimFilterModel>(_settings);
+                    query.ItemsTotalCount = CreditorClaimTabController.GetItemsTotalCountByFilter(query);
+                    query.TabItems = CreditorClaimTabController.GetDataByFilter(query);
+                    QueryModel = query;
+                    return JsonConvert.SerializeObject(query);
                 }
             );
         }

@@ -48,12 +48,12 @@ public class MonitoringTests : IClassFixture<SchemaDatabase>
         public void ExecuteVoidScriptAsync(string javascript) => _scripts.Add(javascript);
         public Task<string> ExecuteScriptAsync(string javascript) { _scripts.Add(javascript); return Task.FromResult(string.Empty); }
 
-        public string Answer(string taskId)
+        public string Answer(string taskId, string outcome = "success")
         {
             while (_scripts.TryTake(out var script, TimeSpan.FromSeconds(30)))
                 if (script.Contains("'" + taskId + "'") || script.Contains("\"" + taskId + "\""))
                 {
-                    Assert.StartsWith("window.externalObj.success", script);
+                    Assert.StartsWith("window.externalObj." + outcome, script);
                     return script;
                 }
             throw new TimeoutException("no answer for task " + taskId);
@@ -280,5 +280,14 @@ public class MonitoringTests : IClassFixture<SchemaDatabase>
             page.Answer(tab.DeniedInclusionInRegister("{\"Claim\":{\"ClaimId\":\"" + second + "\"}}"));
             Assert.DoesNotContain("Кредит-Два", page.Answer(tab.GetData("{\"FilterModel\":{\"limit\":10}}")));
         }
+    }
+
+    [Fact]
+    public void A_claims_tab_request_that_fails_is_answered_with_the_error()
+    {
+        var page = new Page();
+        var tab = new CreditorClaimTabExternal(new ClaimsBridge());
+        tab.OnTabInit(page, null, new MonitoringProceduresSettings { FilterByManagerId = Manager });
+        Assert.Contains("NullReferenceException", page.Answer(tab.GetData(""), "fail"));
     }
 }
