@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Text;
+using System.Text.RegularExpressions;
 using System.Threading.Tasks;
 
 namespace GARTARO.MonitoringProcedures.CreditorClaim.Exntensions
@@ -59,7 +60,7 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim.Exntensions
         {
             if (string.IsNullOrEmpty(value)) return string.Empty;
 
-            return value.Replace("[", "[[]").Replace("]", "[]]").Replace("%", "[%]").Replace("_", "[_]");
+            return Regex.Replace(value, @"[\[\]%_]", "[$0]");
         }
     }
 }
