@@ -47,7 +47,7 @@ public class ExposureSyncTests
 
     static ОбъектКМ_для_экспозиции_digest Digest(string id, string md5, string[] docs) => new ОбъектКМ_для_экспозиции_digest
     {
-        ID_Object = id, md5 = md5, Документы = docs.Select(d => new Документ_к_ОбъектуКМ { filename = d }).ToList()
+        ID_Object = id, md5 = md5, Документы = docs?.Select(d => new Документ_к_ОбъектуКМ { filename = d }).ToList()
     };
 
     static ОбъектКМ_для_экспозиции Obj(string id, string name) => new ОбъектКМ_для_экспозиции { ID_Object = id, Краткое_наименование = name, Категория = "Недвижимость" };
@@ -76,5 +76,18 @@ public class ExposureSyncTests
         Assert.Equal(new[] { "a.jpg", "plan.jpg" }, mart.Objects["A"].docs.OrderBy(d => d));
         Assert.Equal(new[] { "b.jpg" }, mart.Objects["B"].docs);
         Assert.Empty(mart.Objects["D"].docs);
+    }
+
+    [Fact]
+    public void An_object_on_both_sides_whose_source_has_no_document_list_is_synced()
+    {
+        var source = new Source();
+        source.Objects["A"] = (Obj("A", "Квартира"), null);
+        var mart = new DataMart();
+        mart.Objects["A"] = (Obj("A", "Квартира").md5(), new List<string> { "a.jpg" });
+
+        new Обмен_данных_экспозиции_КМ(source, mart).Синхронизировать_объекты_КМ_на_экспозицию(new Процедура_над_должником());
+
+        Assert.Empty(mart.Objects["A"].docs);
     }
 }

@@ -150,7 +150,7 @@ namespace gartaro.datamart
             // Otherwise matching objects are missed and get removed and saved again.
             int compare = текущий_объект_LORDATEC == null ? 1
                 : текущий_объект_Витрины == null ? -1
-                : string.Compare(текущий_объект_LORDATEC.ID_Object, текущий_объект_Витрины.ID_Object, false);
+                : Math.Sign(string.Compare(текущий_объект_LORDATEC.ID_Object, текущий_объект_Витрины.ID_Object, false));
             switch (compare)
             {
                 /* записываем объект из LORDATEC и его документы */
@@ -191,10 +191,12 @@ namespace gartaro.datamart
             // same name yields no change, whatever its content. If a name repeats on one side, the
             // last entry wins in the lookup.
             var raw_объект_на_витрине = new Dictionary<string, Документ_к_ОбъектуКМ>();
-            foreach (var doc in объект_на_витрине.Документы)
-                raw_объект_на_витрине[doc.filename] = doc;
+            if (объект_на_витрине.Документы != null)
+                foreach (var doc in объект_на_витрине.Документы)
+                    raw_объект_на_витрине[doc.filename] = doc;
             List<string> на_сохранение = null;
             var raw_объект_LORDATEC = new Dictionary<string, Документ_к_ОбъектуКМ>();
+            if (объект_LORDATEC.Документы != null)
             foreach (var doc in объект_LORDATEC.Документы)
             {
                 raw_объект_LORDATEC[doc.filename] = doc;
@@ -206,6 +208,7 @@ namespace gartaro.datamart
                 }
             }
             List<string> на_удаление = null;
+            if (объект_на_витрине.Документы != null)
             foreach (var doc in объект_на_витрине.Документы)
             {
                 if (!raw_объект_LORDATEC.ContainsKey(doc.filename))
