@@ -84,10 +84,10 @@ namespace GALRIRIX.Interop.Application1C.Import.Enum
 
 			if (Interrupt) return;
 		
-			// Count() - 1 with the loop starting at 1 and a strict less-than: for a count of 5 the
-			// bound is 4 and indexes 1 to 3 are read.
-			double count = MetadataEnum.Count() -1;
-			for(int i=1; i< count; i++)
+			// Item indexes are one-based, so the loop runs from 1 up to and including Count(): for a
+			// count of 5, indexes 1 to 5 are read.
+			double count = MetadataEnum.Count();
+			for(int i=1; i<= count; i++)
 			{
 				((IUpdate)MetadataItemEnum).Update(MetadataEnum.ItemList(i));
 				
