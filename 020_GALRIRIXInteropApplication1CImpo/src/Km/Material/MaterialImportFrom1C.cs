@@ -86,14 +86,13 @@ namespace GALRIRIX.Interop.Application1C.Import.Km.Material
 					while(_itogi.GetAccount())
 					{
 					
-						// Assigned rather than added, so with several account rows only the last
-						// row's balance remains.
-						km.PriceBalance = _itogi.FDB();
+						// Added rather than assigned, so balances of all account rows are summed.
+						km.PriceBalance += _itogi.FDB();
 					
 						// Quantity is read only from accounts that track amounts; otherwise Count
 						// stays 0.
 						if (_itogi.Account.IsAmount)
-							km.Count = _itogi.FDB("A");
+							km.Count += _itogi.FDB("A");
 					}
 
 				AddKmItem(km);
