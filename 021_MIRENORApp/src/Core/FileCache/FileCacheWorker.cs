@@ -987,11 +987,10 @@ namespace MIRENOR.App.Core.FileCache
                     finally
                     {
                         // Переинициализируем читателя
-                        if (_sr != null)
+                        if (_sr == null)
                         {
                             // _sr was set to null before the delete and is only reset on success,
-                            // so this check is false here and the reader is not recreated after a
-                            // failed move.
+                            // so the reader is recreated here after a failed move.
                             CreateOrReplaceCacheReader();
                         }
                     }
