@@ -45,8 +45,8 @@ namespace MIRENOR.App.Core.ZIP
         private static bool IsUtfEntry(ZipArchiveEntry entry)
         {
             if (entry == null) return false;
-            if (entry.Name == null) return false;
-            var nameArray = entry.Name.ToCharArray();
+            if (entry.FullName == null) return false;
+            var nameArray = entry.FullName.ToCharArray();
             
             foreach(var c in nameArray)
             {
