@@ -292,6 +292,9 @@ namespace MIRENOR.App.Forms.MailList
                 }
                 //пишем ошибку, которую нашли, в окно ошибки
                 WriteError(owner, _currentZipValidationErrors);
+
+                //архив не открылся, создаём пустой пакет
+                Reset(owner);
             }
 
             return isSuccess;
@@ -861,9 +864,10 @@ namespace MIRENOR.App.Forms.MailList
                     );
                 try
                 {
-                    // The rollback moves the backup back over the target. If that fails, the user
-                    // is told where the original copy still is.
-                    File.Move(backupFilePath, _zipController.ResultArchiveFilePath);
+                    // The rollback copies the backup back over the target and then removes it. If
+                    // that fails, the user is told where the original copy still is.
+                    File.Copy(backupFilePath, _zipController.ResultArchiveFilePath, true);
+                    File.Delete(backupFilePath);
                 }
                 catch (Exception excThrow)
                 {
