@@ -143,7 +143,11 @@ namespace MIRENOR.App.Forms.MailProps
                 {
                     _controller.UpdateMailInfo(mailInfoJson, this);
                 }));
-            }).ContinueWith(t => _isAvailableClose = true);
+            }).ContinueWith(t =>
+            {
+                _isAvailableClose = true;
+                t.GetAwaiter().GetResult();
+            });
         }
 
         /// <summary>
