@@ -684,6 +684,7 @@ namespace MIRENOR.App.Forms.MailProps
                 // is marked unsigned and the old signature file is not restored on success.
                 SetMailNotSigned(mailInfo);
                 _zipController.ValidateMail(mailInfo);
+                mailInfo.PdfHash = pdfSelectedFileHash;
                 _dataWorker.Update(_currentIndex, mailInfo);
                 return true;
             }
