@@ -483,6 +483,7 @@ namespace gartaro.valvinia
                 // Status is 0 when the failure had no HTTP response, for example a connection
                 // error. The response body is not read in that case.
                 status = webEx == null ? 0 : webEx.StatusCode;
+                ex.Response?.Close();
                 throw logged(new HttpResponseException("can not read response", request.RequestUri.OriginalString, status, "", ex));
             }
         }
