@@ -320,13 +320,16 @@ namespace GALRIRIX.PrintEnvelope
 							break;
 							
 						case "PaperSize.PaperName":
-							paperName = strval;
+							if (strval != "paper_size_null")
+								paperName = strval;
 							break;
 						case "PaperSize.Width":
-							paperWidth = int.Parse(strval);
+							if (strval != "paper_size_null")
+								paperWidth = int.Parse(strval);
 							break;
 						case "PaperSize.Height":
-							paperHeight = int.Parse(strval);
+							if (strval != "paper_size_null")
+								paperHeight = int.Parse(strval);
 							break;
 
 						// FontMetrics.LoadFromFile reads its own lines from the same reader, so
