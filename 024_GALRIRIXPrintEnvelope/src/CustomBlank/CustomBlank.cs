@@ -705,7 +705,10 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
             {
                 try
                 {
-                    return Image.FromStream(stream);
+                    MemoryStream memory = new MemoryStream();
+                    stream.CopyTo(memory);
+                    memory.Position = 0;
+                    return Image.FromStream(memory);
                 }
                 finally
                 {
