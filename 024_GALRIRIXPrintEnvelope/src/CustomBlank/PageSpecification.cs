@@ -86,10 +86,12 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
             // The loaded value bypasses the setter, so no history item or event results.
             _BackgroundImagePath = reader.ReadElementString("BackgroundImagePath");
 
+            reader.MoveToContent();
+            bool emptyFields = reader.IsEmptyElement;
             reader.ReadStartElement("Fields");
             // Each child's element name picks its type; any other name leaves field null and the
             // read fails.
-            while (reader.NodeType != XmlNodeType.EndElement)
+            while (!emptyFields && reader.NodeType != XmlNodeType.EndElement)
             {
                 FieldSpecification field = null;
                 if (reader.IsStartElement(typeof(FieldSpecification).Name))
@@ -104,8 +106,9 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
                 _Fields.Add(field);
                 reader.MoveToContent();
             }
-            // The first call closes Fields, the second closes PageSpecification.
-            reader.ReadEndElement();
+            // The first call closes a non-empty Fields, the second closes PageSpecification.
+            if (!emptyFields)
+                reader.ReadEndElement();
             reader.ReadEndElement();
         }
 
