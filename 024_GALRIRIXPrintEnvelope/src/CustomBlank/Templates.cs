@@ -1783,8 +1783,8 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
             }
 
             // Any type other than Letter is repaired against the notice layout. Pages are paired
-            // with default pages by position, so the blank is expected to have no more pages than
-            // the default builds: COUNT_PAGES for an envelope, two for a notice.
+            // with default pages by position. Pages beyond those the default builds (COUNT_PAGES
+            // for an envelope, two for a notice) are paired with a freshly built default page.
             ICustomBlank blank_tamplate = blank.TypeBlank == ETypeBlank.Letter ? BuildEnvelopeBlank(COUNT_PAGES) : BuildNotifyBlank();
 
             int index = 0;
@@ -1797,7 +1797,9 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
             {
                 // The page is paired with the default page at the same position. For example, the
                 // second saved page is repaired against the second default page.
-                IPageSpecification normal_page = (IPageSpecification)blank_tamplate.Pages[index];
+                IPageSpecification normal_page = index < blank_tamplate.Pages.Count
+                    ? (IPageSpecification)blank_tamplate.Pages[index]
+                    : (blank.TypeBlank == ETypeBlank.Letter ? GetEnvelopePage() : GetNotifyPage());
                 ++index;
                 foreach (IFieldSpecification normal_field in normal_page.Fields)
                 {
