@@ -474,10 +474,12 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
         /// </summary>
         public PointF TransformPoint(Point point, PointF scale)
         {
-            Graphics g = Graphics.FromHwnd((_Parent as Control).Handle);
-            float x = (float)((float)point.X / scale.X *254.0/g.DpiX/10.0);
-            float y = (float)((float)point.Y / scale.Y *254.0/g.DpiY/10.0);
-            return new PointF(x, y);
+            using (Graphics g = Graphics.FromHwnd((_Parent as Control).Handle))
+            {
+                float x = (float)((float)point.X / scale.X *254.0/g.DpiX/10.0);
+                float y = (float)((float)point.Y / scale.Y *254.0/g.DpiY/10.0);
+                return new PointF(x, y);
+            }
         }
         #endregion
 
