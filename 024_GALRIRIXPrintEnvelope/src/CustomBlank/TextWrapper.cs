@@ -132,12 +132,13 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
 								int index = 0;
 								if (_Lines.Count > 0)
 								{
-									ArrayList keys = new ArrayList(_Lines.Keys);
-									ITextLineLocation keyFirst = keys[0] as ITextLineLocation;
-									index = _Field.NormalLocation.Lines.IndexOf(keyFirst);
+									ITextLineLocation keyFirst = null;
+									foreach (ITextLineLocation loc in _Field.NormalLocation.Lines)
+										if (_Lines.ContainsKey(loc)) { keyFirst = loc; break; }
+									index = keyFirst == null ? 0 : _Field.NormalLocation.Lines.IndexOf(keyFirst);
 									// If the first placed line already holds text, leftovers start
 									// on the line after it.
-									if ((string)_Lines[keyFirst] != string.Empty)
+									if (keyFirst != null && (string)_Lines[keyFirst] != string.Empty)
 										index++;
 								}
 
@@ -169,7 +170,7 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
 										_Lines.Add(_Field.NormalLocation.Lines[0], string.Empty);
 
 									int index = 0;
-									while (_Field.NormalLocation.Lines.Count < index && (string)_Lines[_Field.NormalLocation.Lines[index]] != string.Empty)
+									while (index < _Field.NormalLocation.Lines.Count - 1 && (string)_Lines[_Field.NormalLocation.Lines[index]] != string.Empty)
 										index++;
 
 									string s = (string)_Lines[_Field.NormalLocation.Lines[index]];
