@@ -472,7 +472,7 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
 
       InitPage(0, imgPath);
       // A one-page blank leaves customBlankView2 holding whatever page it had before.
-      // SetVisiblePages reuses that page when the user later picks two pages.
+      // SetVisiblePages reuses that page only if it belongs to this blank.
       if(blank.Pages.Count == 2)
       {
         InitPage(1, imgPath);
@@ -578,11 +578,11 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
       // so they can be added back.
       tabPage2.Parent = count_pages == 2 ? tabControl1:null;
 
-      // When growing to two pages, the page still held by customBlankView2 is reused. Otherwise a
-      // template page for the current type is built.
+      // When growing to two pages, the page still held by customBlankView2 for this blank is
+      // reused. Otherwise a template page for the current type is built.
       if(count_pages == 2 && Blank.Pages.Count == 1)
       {
-        IPageSpecification page = customBlankView2.CurrentPage;
+        IPageSpecification page = customBlankView2.CurrentBlank == Blank ? customBlankView2.CurrentPage : null;
         if(page == null)
         {
           init = true;
