@@ -145,7 +145,10 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
 			// stay.
 			foreach (Control ctrl in new ArrayList(gbName.Controls))
 				if (ctrl as LineAlign != null)
+				{
 					gbName.Controls.Remove(ctrl);
+					ctrl.Dispose();
+				}
 
 			LineAlign align = null;
 			foreach (ITextLineLocation lineLoc in _Spec.ExtraLocation.Lines)

@@ -42,6 +42,7 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
 		{
 			if( disposing )
 			{
+				_Location.OnChange -= new EventHandler(_Location_OnChange);
 				if(components != null)
 				{
 					components.Dispose();
