@@ -299,9 +299,10 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
 			// 0.5, and a spec value outside that range makes the assignment throw.
 			numX.Value = (decimal)_Spec.MaxFontHeight;
 			numY.Value = (decimal)_Spec.MinFontHeight;
+			this.cbJustify.Checked = (_Spec.Align == FieldContentAlignment.Justify);
+			this.numExpectedChars.Enabled = cbJustify.Checked;
 			_StopEvents = false;
 
-			this.cbJustify.Checked = (_Spec.Align == FieldContentAlignment.Justify);
 			// numExpectedChars keeps the default range of 0 to 100, so a larger count throws here.
 			this.numExpectedChars.Value = (decimal)_Spec.ExpectedCountOfChars;
 		}
