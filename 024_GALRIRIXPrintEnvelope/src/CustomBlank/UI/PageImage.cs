@@ -36,7 +36,13 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
     /// "C:\Img\a.png", but a rooted text such as "D:\x.png" is returned unchanged.
     /// </summary>
     private string _FullImageFileName
-    { get{ return Path.Combine(imgPath, txtPath.Text); } }
+    {
+      get
+      {
+        try { return Path.Combine(imgPath, txtPath.Text); }
+        catch (ArgumentException) { return string.Empty; }
+      }
+    }
 
     public PageImage()
     {
@@ -210,7 +216,7 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
 					// file. No keeps the existing one under that name. Cancel aborts.
 					string fileName = Path.GetFileName(dialog.FileName);
 					string newFileName = Path.Combine(imgPath, fileName);
-					if(File.Exists(newFileName) && (newFileName.ToLower().Trim() != dialog.FileName.ToLower().Trim()))
+					if(File.Exists(newFileName) && (Path.GetFullPath(newFileName).ToLower().Trim() != Path.GetFullPath(dialog.FileName).ToLower().Trim()))
 					{
 						string message = string.Format("Файл c именем \"{0}\"\r\n уже существует в папке \"{1}\",\r\n хотите заменить его новым?", fileName, imgPath);
 						DialogResult result = MessageBox.Show(this, message, "Предупреждение",
