@@ -114,7 +114,7 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
       // ResumeLayout(false) on the inner editor leaves the pending layout to the outer
       // ResumeLayout.
       m_BlankEditor.ResumeLayout(false); log.Error("m_NotifyEditor.ResumeLayout(false);"); m_BlankEditor.TraceControlStates();
-      log.Error("this.ResumeLayout(false);"); this.ResumeLayout(false);
+      log.Error("this.ResumeLayout(true);"); this.ResumeLayout(true);
       log.Error("AttachBlank }");
     }
 
