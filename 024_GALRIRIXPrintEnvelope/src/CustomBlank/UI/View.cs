@@ -246,8 +246,8 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
                 {
                     bool flag = false;
                     // Scans from the last shape to the first, which matches what is painted on
-                    // top. The loop does not stop at the first hit, so every enabled shape under
-                    // the cursor goes through the selection rules below.
+                    // top. The loop stops at the first enabled shape hit, so only the topmost one
+                    // under the cursor goes through the selection rules below.
                     for (int i = this._Shapes.Length - 1; i >= 0; i--)
                     {
                         if (this._Shapes[i].Hit(p, this.ViewScale) && this._Shapes[i].TextLocation.Enabled)
@@ -281,6 +281,7 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
                             // clears the current field.
                             this.CurrentSpecification = this.IsSingle ? ((this._SelectedShapes[0] as TextLineShape).Specification as IFieldSpecification) : null;
                             flag = true;
+                            break;
                         }
                     }
                     // A click on empty space without the control key clears the selection and
