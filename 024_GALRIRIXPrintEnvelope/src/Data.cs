@@ -317,7 +317,7 @@ namespace GALRIRIX.PrintEnvelope
             System.Uri uri = new System.Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase);
             // The log is written beside the executing assembly, e.g. "app.exe" gives
             // "app.exe.ed.txt".
-            string path = uri.AbsolutePath;
+            string path = uri.LocalPath;
             WriteToFile(path + ".ed.txt");
         }
         #endregion
