@@ -27,7 +27,7 @@ namespace GALRIRIX.PrintEnvelope
 			float h5, float h_5,
 			float delta_g)
 		{
-			// delta_g is accepted but not stored, so delta_h keeps its previous value.
+			// delta_g is stored as delta_h.
 			this.H = H;
 			this.h1 = h1;
 			this.h2 = h2;
@@ -37,6 +37,7 @@ namespace GALRIRIX.PrintEnvelope
 			this.n = n;
 			this.h5 = h5;
 			this.h_5 = h_5;
+			this.delta_h = delta_g;
 		}
 
 		/// <summary>
@@ -236,7 +237,8 @@ namespace GALRIRIX.PrintEnvelope
         public object Clone()
         {
             EnvelopeMetrics et = new EnvelopeMetrics();
-            // The clone does not copy envelope, so it keeps its default value.
+            // The clone also copies envelope.
+            et.envelope = envelope;
             et.InitH(H, h1, h2, h_2, h3, h4, n, h5, h_5, delta_h);
             et.InitL(L, l1, l2, l3, l4, l5,l6, l7, l8, delta_l);
             et.InitPositionFonts(PositionsFont0, PositionsFont1, PositionsFont2);
