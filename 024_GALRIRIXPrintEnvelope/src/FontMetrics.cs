@@ -134,6 +134,7 @@ namespace GALRIRIX.PrintEnvelope
             string str="";
             float width=0;
             float height=0;
+            int read=0;
             while ( null != (line = reader.ReadLine()) )
             {
                 if (line.Trim()!="" && ConstPrinterParams.SplitNameValue(line, ref varname, ref varvalue)) 
@@ -147,10 +148,11 @@ namespace GALRIRIX.PrintEnvelope
                             height = float.Parse(varvalue);
                             break;
                         case "key.Length":
-                            if (str!="")
+                            if (read>0)
                             {
                                 res[str] = new SizeF(width,height);
                             }
+                            read++;
                             width = 0;
                             height = 0;
 
@@ -168,14 +170,14 @@ namespace GALRIRIX.PrintEnvelope
                     }
                 }
 
-                // Stops once keys-1 entries are stored and the last entry's size has been read.
-                // The last entry is stored after the loop. A zero width or height delays the stop.
-                if (res.Count>=keys-1 && width!=0 && height!=0)
+                // Stops once the last entry's key and its Height line have been read.
+                // The last entry is stored after the loop.
+                if (read>=keys && line.Trim()!="" && varname=="Height")
                 {
                     break;
                 }
             }
-            if (str!="")
+            if (read>0)
             {
                 res[str] = new SizeF(width,height);
             }

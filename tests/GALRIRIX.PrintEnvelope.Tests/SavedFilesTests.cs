@@ -16,6 +16,33 @@ namespace GALRIRIX.PrintEnvelope.Tests
     public class SavedFilesTests
     {
         [Fact]
+        public void PrinterParametersLoadBackAsSaved()
+        {
+            string file = Path.Combine(Path.GetTempPath(), "pp-" + Guid.NewGuid().ToString("N") + ".txt");
+            try
+            {
+                // The parameters recorded while measuring: no paper size was asked for, and the
+                // empty address line was measured with one font, the city with another.
+                var sniffer = new PrinterParamsSniffer(new ConstPrinterParams());
+                sniffer.MeasureString("", new Font(FontFamily.GenericSansSerif, 10));
+                sniffer.MeasureString("Москва", new Font(FontFamily.GenericSansSerif, 12));
+                sniffer.SaveToFile(file);
+                string saved = File.ReadAllText(file);
+
+                var loaded = new ConstPrinterParams();
+                loaded.LoadFromFile(file);
+                loaded.SaveToFile(file);
+
+                Assert.Null(loaded.PaperSize);
+                Assert.Equal(saved, File.ReadAllText(file));
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
+        [Fact]
         public void BlankWithAnEmptyBackSideLoadsBack()
         {
             string file = Path.Combine(Path.GetTempPath(), "blank-" + Guid.NewGuid().ToString("N") + ".xml");
