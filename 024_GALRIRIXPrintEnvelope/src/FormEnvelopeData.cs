@@ -1392,13 +1392,13 @@ namespace GALRIRIX.PrintEnvelope
         private void lnkAdditionalFields_LinkClicked(object sender, System.Windows.Forms.LinkLabelLinkClickedEventArgs e)
         {
             PostLetterFields fields = new PostLetterFields();
-            // The dialog is pre-filled from m_Data, not copyData.
-            fields.AmountOfCOD =m_Data.AmountOfCOD;
-            fields.FeeForShipping = m_Data.FeeForShipping;
-            fields.PostalNumber = m_Data.PostalNumber;
-            fields.Price = m_Data.Price;
-            fields.SpecialNote = m_Data.SpecialNote;
-            fields.Weight = m_Data.Weight;
+            // The dialog is pre-filled from copyData, which holds any pending edits.
+            fields.AmountOfCOD =copyData.AmountOfCOD;
+            fields.FeeForShipping = copyData.FeeForShipping;
+            fields.PostalNumber = copyData.PostalNumber;
+            fields.Price = copyData.Price;
+            fields.SpecialNote = copyData.SpecialNote;
+            fields.Weight = copyData.Weight;
             FormPostLetterFields f = new FormPostLetterFields();
             f.DataLoad(fields);
             if(f.ShowDialog(this)==DialogResult.OK)
