@@ -161,7 +161,7 @@ namespace GALRIRIX.PrintEnvelope
 			this.btnClose.Size = new System.Drawing.Size(120, 23);
 			this.btnClose.TabIndex = 0;
 			this.btnClose.Text = "Продолжить";
-			this.btnClose.Click += new System.EventHandler(btnClose_Click);
+			this.chkDetails.CheckedChanged += new System.EventHandler(btnClose_Click);
 			// 
 			// AcceptButton
 			// 
