@@ -971,6 +971,8 @@ namespace GALRIRIX.PrintEnvelope
         {
             // Numpad plus and minus zoom wherever focus is. PageDown and PageUp change envelope
             // only while the preview has focus, and only within 0 to m_EnvelopeCount − 1.
+            if (sender != this)
+                return;
             if(e.KeyValue == 107)
                 this.DoZoomIn();
             else if(e.KeyValue == 109)
@@ -1115,6 +1117,7 @@ namespace GALRIRIX.PrintEnvelope
             if (printingNow)
             {
                 _lastSettingsPrint = new Dictionary<string,object>();
+                _lastPrintDocument = -1;
                 bool errorSetPrinter = false;
                 // GetKeyState is negative while the key is held. A test print is offered only with
                 // Shift and Control both down at the moment Print is clicked.
@@ -1226,8 +1229,8 @@ namespace GALRIRIX.PrintEnvelope
             int coun_env_on_page = print_manager.m_CountEnvOnPage;
             int index = coun_env_on_page * this.m_CurrentEnvelope;
 
-            Data[] data = new Data[coun_env_on_page];
-            Array.Copy((Array)m_DataArr, index, (Array)data, 0, coun_env_on_page);
+            Data[] data = new Data[Math.Min(coun_env_on_page, m_DataArr.Length - index)];
+            Array.Copy((Array)m_DataArr, index, (Array)data, 0, data.Length);
 
             Settings settings = Settings.GetInstance();
             // With several envelopes per page, a popup chooses which one to edit.
