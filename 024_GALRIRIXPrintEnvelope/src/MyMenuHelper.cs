@@ -48,7 +48,8 @@ namespace GALRIRIX.PrintEnvelope
 			MyMenuItem menuItem = sender as MyMenuItem;
 			Data data = menuItem.Tag as Data;
 			// Needs the delegate from the three-argument constructor.
-			delegateEditData.Invoke(data);
+			if(delegateEditData != null)
+				delegateEditData.Invoke(data);
 		}
 
 		private void myMenuItem_Paint(object sender, SmartItemPaintEventArgs e)
