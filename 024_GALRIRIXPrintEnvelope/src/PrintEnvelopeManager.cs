@@ -226,14 +226,14 @@ namespace GALRIRIX.PrintEnvelope {
         /// <summary>
         /// Returns the start position of a frame of FrameSize inside PageSize. For example, Middle
         /// with page 210, frame 162 and offset 3 gives 3 + 0.5 * 48 = 27. Right gives 3 + 48 = 51.
-        /// None keeps the offset as it is. Any other mode, Left included, gives 0, and the offset
-        /// is dropped.
+        /// None keeps the offset as it is. Any other mode, Left included, also gives the offset
+        /// itself.
         /// </summary>
         private float AlignPosition(AlignMode mode, float PageSize, float FrameSize, float Offset) {
             if (mode == AlignMode.None) return Offset;
             else if (mode == AlignMode.Middle) return Convert.ToSingle(Offset + 0.5 * (PageSize - FrameSize));
             else if (mode == AlignMode.Right) return Convert.ToSingle(Offset + (PageSize - FrameSize));
-            return 0;
+            return Offset;
         }
 
         private void Swap(ref float a, ref float b) {

@@ -65,5 +65,52 @@ namespace GALRIRIX.PrintEnvelope.Tests
                 File.Delete(file);
             }
         }
+
+        [Fact]
+        public void SeveralEnvelopesOnASheetAreSetSideBySide()
+        {
+            Settings settings = Settings.GetInstance();
+            EnvelopeSize oldSize = settings.AEnvelopeSize;
+            RealGraphicPrinter.Debug = true;
+            settings.AHighlightPrintableArea = false;
+            settings.APrintSomeEnv = true;
+            settings.AEnvelopeSize = EnvelopeSize.EnvelopeC6;
+            try
+            {
+                var printer = new RealGraphicPrinter();
+                printer.PrinterParams.IsRealPrinter = false;
+                printer.PrinterParams.PaperSize = PrintEnvelopeManager.PaperSizeA3;
+                var data = new[]
+                {
+                    new Data { ToName = "Первый", ToAddr = "Москва", ToIndex = "101000" },
+                    new Data { ToName = "Второй", ToAddr = "Тверь", ToIndex = "170100" },
+                };
+                string log;
+                using (var bitmap = new Bitmap(1654, 1169))
+                using (Graphics graphics = Graphics.FromImage(bitmap))
+                {
+                    graphics.PageUnit = GraphicsUnit.Millimeter;
+                    printer.SetGraphics(graphics);
+                    var manager = new PrintEnvelopeManager(printer, data, false, "");
+                    manager.Begin_Print();
+                    manager.Print_Page();
+                    manager.End_Print();
+                    var writer = new StringWriter();
+                    printer.SaveLog(writer);
+                    log = writer.ToString();
+                }
+                // Each envelope is drawn from a fresh transform moved to its place on the sheet.
+                var places = Regex.Matches(log, @"ResetTransform\s+TranslateTransform ([-\d.]+),")
+                    .Cast<Match>().Select(m => float.Parse(m.Groups[1].Value, CultureInfo.InvariantCulture)).ToList();
+                // C6 is 162 mm long, so the second envelope starts 162 mm to the right of the first.
+                Assert.Equal(2, places.Count);
+                Assert.Equal(162, places[1] - places[0], 0);
+            }
+            finally
+            {
+                settings.APrintSomeEnv = false;
+                settings.AEnvelopeSize = oldSize;
+            }
+        }
     }
 }
