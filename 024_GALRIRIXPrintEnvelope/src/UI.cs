@@ -65,6 +65,8 @@ namespace GALRIRIX.PrintEnvelope
 			
 			IList specs = PrintNotification ? settings.StandardNotifyBlankSpecs : settings.StandardEnvelopeBlankSpecs;
 			// search for any Stds
+			if (specs.Count == 0)
+				return;
 			EnvelopeSpec spec = (EnvelopeSpec)specs[0];
 			settings.AEnvelopeSize = spec.Type;
 			manager.CurrentIndex = spec.iCustomBlank;
@@ -85,9 +87,10 @@ namespace GALRIRIX.PrintEnvelope
 				manager.CurrentIndex   = settings.ACustomBlankIndex;
 			}
 			
-			// The result is discarded, so an invalid selection is not corrected here; the size and
-			// index loaded above stay in place.
-			ValidSelectedEnvelope();
+			// An invalid selection is replaced here with the first standard entry for the current
+			// mode; a valid size and index loaded above stay in place.
+			if (!ValidSelectedEnvelope())
+				SetAnySelectedEnvelope();
 			// A null Blanks array counts as zero blanks.
 			settings.ACountBlank = manager.Blanks == null ? 0 : manager.Blanks.Length;
 			Settings.DefaultEnvOffset(settings, settings.AEnvelopeSize);
