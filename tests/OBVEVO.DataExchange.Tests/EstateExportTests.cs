@@ -49,6 +49,20 @@ public class EstateExportTests : IDisposable
         Assert.DoesNotContain("Списанный навес", names);
     }
 
+    /// <summary>A cash item whose bank account is gone is written with empty bank fields.</summary>
+    [Fact]
+    public void CashItemWhoseBankAccountIsGoneIsWrittenWithoutBankDetails()
+    {
+        _db.Insert("ItemList", ("item_id", Guid.NewGuid()), ("manproc_id", _manProcId), ("group_id", new Guid("0000000c-0000-0000-0000-000000000000")),
+            ("item_number", 2), ("name", "Расчётный счёт"), ("item_sum", 1500.0), ("type6", 1), ("bank", Guid.NewGuid()), ("item_exclude", false),
+            ("item_sold", false), ("item_deposit", false), ("is_write_off", false), ("is_available", true), ("at_balance", true));
+        var exporter = Activator.CreateInstance(typeof(OBVEVO.DataExchange.DataTransferProcedureInfo).Assembly.GetType("App.EstateExport.EstateXmlExporter"));
+        var xml = (byte[])exporter.GetType().GetMethod("ExportXml").Invoke(exporter, new object[] { _manProcId });
+
+        var names = XDocument.Load(new MemoryStream(xml)).Descendants().Where(e => e.Name.LocalName == "Наименование").Select(e => e.Value).ToList();
+        Assert.Contains("Расчётный счёт", names);
+    }
+
     public void Dispose()
     {
         Thread.CurrentThread.CurrentCulture = _culture;

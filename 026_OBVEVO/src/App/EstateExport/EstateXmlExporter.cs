@@ -181,8 +181,8 @@ namespace App.EstateExport
                             // The bank fields fall back to empty strings when the row has no bank
                             // or no bank contact is found.
                             account = DeptorAccountBO.GetById( listRow.bank ).DeptorAccount.FirstOrDefault();
-                            var bankContacts = ContactBO.GetById( account.account_contact_id );
-                            bankContact = bankContacts.Contact.Count > 0 ? bankContacts.Contact[0] : null;
+                            var bankContacts = account != null ? ContactBO.GetById( account.account_contact_id ) : null;
+                            bankContact = bankContacts != null && bankContacts.Contact.Count > 0 ? bankContacts.Contact[0] : null;
                         }
 
                         item.Дополнительная_информация_денежные_средства = new Информация_о_денежных_средствах
