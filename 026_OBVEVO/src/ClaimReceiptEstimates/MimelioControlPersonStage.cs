@@ -317,8 +317,15 @@ namespace ClaimReceiptEstimates
             }
             // A Completed status counts as success even when the list could not be saved.
             return true;
+          case ControlPersonTaskStatuses.Error:
+            // The task id is cleared and the failure time recorded, which starts the 24-hour hold,
+            // and polling stops.
+            mimelioCpBO.DeleteMimelioSavedTaskData(manProcId);
+            mimelioCpBO.SaveMimelioControlPersonLoadDateIfFail(manProcId, procedure.DebtorInfo.INN, procedure.DebtorInfo.OGRN, DateTime.Now);
+            loaded.Add(procedure);
+            return false;
         }
-        // Still-running and failed tasks return true here and stay in the polling list until tries
+        // Still-running tasks return true here and stay in the polling list until tries
         // run out.
         return true;
       }
