@@ -415,7 +415,7 @@ namespace Exposure
                     continue;
                 }
 
-                if (_groups.ContainsKey(item.group_id))
+                if (!item.Isgroup_idNull() && _groups.ContainsKey(item.group_id))
                 {
                     var parentGroupId = _groups[item.group_id];
                     if (parentGroupId == AdditionalDocumentationDomainId || parentGroupId == AdditionalMaterialsDomainId)
