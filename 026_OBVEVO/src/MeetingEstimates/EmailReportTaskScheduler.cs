@@ -115,7 +115,17 @@ namespace MeetingEstimates
 			catch (Exception exception)
 			{
 				if (trans != null)
-					trans.Rollback();
+				{
+					// The connection is already closed here, which discards an uncommitted transaction.
+					try
+					{
+						trans.Rollback();
+					}
+					catch (Exception rollbackException)
+					{
+						_log.Warn("Не удалось откатить транзакцию", rollbackException);
+					}
+				}
 
 				const string message = "Произошла ошибка при создании задачи на отправку отчета на эл.почту кредиторов";
 				failed(message);
