@@ -132,6 +132,7 @@ namespace MeetingEstimates
 					BackgroundTasksDAO.DoInsert(conn, backgroundTask, trans);
 
 					trans.Commit();
+					trans = null;
 
 					const string successMessage = "Успешно создали задачу на сохранение отчета АУ в Word";
 
@@ -145,7 +146,16 @@ namespace MeetingEstimates
 				// trans is null when the failure happens before BeginTransaction, so there is
 				// nothing to roll back.
 				if (trans != null)
-					trans.Rollback();
+				{
+					try
+					{
+						trans.Rollback();
+					}
+					catch (Exception rollbackException)
+					{
+						_log.Error("Не удалось откатить транзакцию", rollbackException);
+					}
+				}
 
 				const string commonMessage = "Произошла ошибка при создании задачи на сохранение отчета АУ в Word";
 				failed(commonMessage);
