@@ -67,7 +67,7 @@ namespace OBVEVO.DataExchange
 
         /// <summary>
         /// Cuts everything from the first '(' when the name ends with ')'; "Определение (копия)"
-        /// becomes "Определение " with its trailing space kept.
+        /// becomes "Определение" with trailing whitespace removed.
         /// </summary>
         private static String RemoveSuffix(String name)
         {
@@ -75,7 +75,7 @@ namespace OBVEVO.DataExchange
             if (name.EndsWith(")") && name.Contains("("))
             {
                 int indOfOpen = name.IndexOf('(');
-                name = name.Remove(indOfOpen, name.Length - indOfOpen);
+                name = name.Remove(indOfOpen, name.Length - indOfOpen).TrimEnd();
             }
             return name;
 
