@@ -45,8 +45,8 @@ namespace OBVEVO.DataExchange.DataMartAuthForm
             InitializeComponent();
             // Set after InitializeComponent so it overrides the designer's font-based scaling with
             // DPI scaling.
-            this.AutoScaleDimensions = new System.Drawing.SizeF(120F, 120F);
 			this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi;
+            this.AutoScaleDimensions = new System.Drawing.SizeF(96F, 96F);
             GoogleAnalytics.Instance().SendScreen(Text);
         }
 		
