@@ -449,10 +449,6 @@ namespace OBVEVO.DataExchange
                     DateTime uploadTime = DateTime.Now;
                     log.Debug("Окончание Datamart Upload");
 
-                    // The hash is stored before the response is checked, so it is saved even when
-                    // the server returns error_text.
-                    DataExchangeBO.UpdateDataMartFileHash(procedureInfo.DataMartFileHash, procedureInfo.ManProcID);
-
                     if (res != null && archiveInBytes != null)
                     {
                         if (!string.IsNullOrEmpty(res.error_text))
@@ -482,10 +478,11 @@ namespace OBVEVO.DataExchange
                         }
                     }
 
-                    // Login and password from the response are kept only when the upload reports
-                    // no error.
+                    // Login and password from the response, and the file hash, are kept only when
+                    // the upload reports no error.
                     if (res != null && string.IsNullOrEmpty(res.error_text))
                     {
+                        DataExchangeBO.UpdateDataMartFileHash(procedureInfo.DataMartFileHash, procedureInfo.ManProcID);
                         procedureInfo.ExportedToDataMart = true;
                         procedureInfo.Login = res.login;
                         procedureInfo.Password = res.password;
@@ -1475,8 +1472,9 @@ namespace OBVEVO.DataExchange
                         var zipFilePath = bndFilePath.Replace(".bnd", "");
                         filePath = zipFilePath;
                         // Compared below with Размер_связанного_файла. A copy goes ahead only when
-                        // the two sizes are equal.
-                        var zipLength = long.Parse(match[1].ToString());
+                        // the two sizes are equal, so a data file not yet synced is left for later.
+                        var zipFile = new FileInfo(zipFilePath);
+                        var zipLength = zipFile.Exists ? zipFile.Length : -1;
                         BndFileModel bndModel;
                         string bndModelnameRawText = string.Empty;
 
@@ -1754,6 +1752,9 @@ namespace OBVEVO.DataExchange
                     result = null;
                     break;
                 }
+
+                if (result.portion == null)
+                    break;
 
                 foreach (ОбъектКМ_для_экспозиции_digest km in result.portion)
                 {
