@@ -341,9 +341,9 @@ namespace OBVEVO.DataExchange.DataTransferForm
                     OverallProgress();//прогрессбар
                 }
                 // iCheker4 is the operation whose estimate receives the log lines. While no header
-                // has been matched it becomes -2, and the estimate block below is skipped because
+                // has been matched it is 0, and the estimate block below is skipped because
                 // iCheker is still -1.
-                iCheker4 = iCheker - 1;
+                iCheker4 = Math.Max(iCheker - 1, 0);
             }
             // Only an exact match of the whole message counts here. A prefixed or extended text
             // does not set Result.
@@ -357,7 +357,7 @@ namespace OBVEVO.DataExchange.DataTransferForm
                 // iCheker counts the headers seen and stops growing at the number of operations.
                 // The first header only starts operation 0. Each later header closes the previous
                 // operation (100 %, 0 time left) and moves iCheker4 to the next one.
-                if (iCheker < ArrayProgress.Length)
+                if (iCheker != -1 && iCheker < ArrayProgress.Length)
                 {
                     iCheker++;
 
