@@ -41,6 +41,7 @@ namespace OBVEVO.DataExchange
         {
             var dic1 = GetDictionaryByFilePath(docsList1);
             var dic2 = GetDictionaryByFilePath(docsList2);
+            var usedPaths = new HashSet<string>();
             foreach (CourtDocInfo doc in dic1.Values)
             {
                 string newFilePath = doc.FilePath;
@@ -53,10 +54,11 @@ namespace OBVEVO.DataExchange
                     {
                         newFilePath = DocRenamer.MarkFileAsDuplicate(newFilePath);
 
-                    } while (dic1.ContainsKey(newFilePath));
+                    } while (dic1.ContainsKey(newFilePath) || usedPaths.Contains(newFilePath));
                 }
 
                 doc.FilePath = newFilePath;
+                usedPaths.Add(newFilePath);
             }
 
             return dic1;
