@@ -48,7 +48,7 @@ namespace OBVEVO.DataExchange.Report.Xml
         }
 
         /// <summary>
-        /// Serializes the given data. No validation runs on this path.
+        /// Serializes the given data and validates it against the ReportPhysical schema.
         /// </summary>
         public static byte[] CreateActualXmlForReport(Информация_для_отчета_АУ data)
         {
@@ -59,6 +59,9 @@ namespace OBVEVO.DataExchange.Report.Xml
                 using (var stream = WriteContentToStream(data))
                 {
                     stream.Position = 0;
+
+                    // A schema failure only logs; validation errors reach the caller.
+                    IsValidContent(stream);
 
                     stream.Position = 0;
 
