@@ -83,6 +83,34 @@ public class DatamartExportTests : IDisposable
         Assert.Equal(300m, decimal.Parse(repayment.Element(Ns + "Сумма").Value));
     }
 
+    /// <summary>
+    /// The registry of the archive (OperatingInfoXmlBuilder): a creditor's written-off entry is left out, and a
+    /// repayment entered in the registry without a note is read.
+    /// </summary>
+    [Fact]
+    public void RegistryLeavesOutWrittenOffEntriesAndReadsRepaymentsWithoutNote()
+    {
+        var included = RegistryClaim((short)DBCommon.CreditorRegistryState.CONFIRMED);
+        RegistryClaim((short)DBCommon.CreditorRegistryState.LEAVE);
+        var histId = Guid.NewGuid();
+        _db.Insert("CreditorClaimHistory", ("hist_id", histId), ("root_id", histId), ("claim_id", included),
+            ("date_paid", new DateTime(2023, 5, 1)), ("sum_paid", 100m), ("date_in", new DateTime(2023, 5, 2)));
+
+        var creditor = Assert.Single(new OperatingInfoXmlBuilder().FillCreditors(_manProcId));
+        var claim = Assert.Single(creditor.Claims);
+        Assert.Equal(included, claim.ClaimId);
+        Assert.Equal("02.05.2023", Assert.Single(claim.ClaimHistories).Реестр.Внесено.Дата);
+    }
+
+    Guid RegistryClaim(short queue)
+    {
+        Guid registryId = Guid.NewGuid(), claimId = Guid.NewGuid();
+        _db.Insert("CreditorRegistry", ("registry_id", registryId), ("root_id", registryId), ("manproc_id", _manProcId),
+            ("contact_id", _creditorId), ("queue", queue), ("part", (short)0), ("number_line", 1));
+        _db.Insert("CreditorClaim", ("claim_id", claimId), ("registry_id", registryId), ("claim_sum", 1000m), ("number_line", 1));
+        return claimId;
+    }
+
     [Fact]
     public void ValidatorRejectsXmlThatBreaksTheSchema()
     {

@@ -133,17 +133,17 @@ namespace OBVEVO.DataExchange.Xml
             {
                 Кредитор_Тип creditor = null;
                 
+                // если кредитор списан и он списан без присоединения - пропускается
+                if ((registryRow.queue >= 11 && registryRow.queue <= 15)
+                    || registryRow.queue == (int)DBCommon.CreditorRegistryState.LEAVE)
+                {
+                    continue;
+                }
+
                 // One contact can own several registry rows. The first row creates the creditor,
                 // and later rows only add their claims to it.
                 if (!creditorDict.ContainsKey(registryRow.contact_id))
                 {
-                    // если кредитор списан и он списан без присоединения - пропускается
-                    if ((registryRow.queue >= 11 && registryRow.queue <= 15)
-                        || registryRow.queue == (int)DBCommon.CreditorRegistryState.LEAVE)
-                    {
-                        continue;
-                    }
-
                     var contactDs = ContactBO.GetById(registryRow.contact_id);
                     if (contactDs.Contact.Count > 0)
                     {
@@ -501,9 +501,9 @@ namespace OBVEVO.DataExchange.Xml
                     history.Реестр = new Реестр_Тип();
                     history.Реестр.Внесено = new Реестр_документ_Тип();
                     history.Реестр.Внесено.Дата = historyRow.date_in.ToString("dd.MM.yyyy");
-                    // note is copied as it is, so a null note leaves the reason element empty or
+                    // note is copied when present, so a null note leaves the reason element empty or
                     // absent.
-                    history.Реестр.Внесено.Основание = historyRow.note;
+                    history.Реестр.Внесено.Основание = historyRow.IsnoteNull() ? null : historyRow.note;
                 }
 
                 historyList.Add(history);
