@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 
 namespace OBVEVO.DataExchange.Xml {
     /// <summary>
@@ -15,7 +16,7 @@ namespace OBVEVO.DataExchange.Xml {
         public static System.Nullable<System.DateTime> SetDate(string dateValue) {
             // Null or "" gives a null date. Any other text that fails to parse throws
             // FormatException.
-            return !string.IsNullOrEmpty(dateValue) ? new DateTime?(DateTime.Parse(dateValue)) : new DateTime?();
+            return !string.IsNullOrEmpty(dateValue) ? new DateTime?(DateTime.ParseExact(dateValue, "d.M.yyyy", CultureInfo.InvariantCulture)) : new DateTime?();
         }
     }
 }
