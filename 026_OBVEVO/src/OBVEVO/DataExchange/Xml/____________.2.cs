@@ -37,9 +37,9 @@ namespace OBVEVO.DataExchange.Xml
 
         public Кредитор_Тип()
         {
-            // Defaults to the organisation form. A person creditor needs this set to false, or its
-            // FL data is silently dropped and the Организация element is written instead, possibly
-            // empty.
+            // Defaults to the organisation form. A person creditor that also has Organization set
+            // needs this set to false, or its FL data is silently dropped and the Организация
+            // element is written instead.
             IsOrganization = true;
 
         }
@@ -74,12 +74,12 @@ namespace OBVEVO.DataExchange.Xml
         }
         
         /// <summary>
-        /// Writes the organisation element exactly when IsOrganization is true, whether or not
-        /// Organization is null. If it is null, nothing is written for it.
+        /// Writes the organisation element when IsOrganization is true, unless Organization is null
+        /// and FL is set, in which case FL is written instead. If both are null, nothing is written.
         /// </summary>
         public bool ShouldSerializeOrganization()
         {
-            return IsOrganization;
+            return IsOrganization && (Organization != null || FL == null);
         }
 
         [System.Xml.Serialization.XmlElementAttribute("Физическое_лицо")]
@@ -101,7 +101,7 @@ namespace OBVEVO.DataExchange.Xml
         /// </summary>
         public bool ShouldSerializeFL()
         {
-            return !IsOrganization;
+            return !ShouldSerializeOrganization();
         }
 
         [System.Xml.Serialization.XmlElementAttribute("Адрес_почтовых_уведомлений")]
