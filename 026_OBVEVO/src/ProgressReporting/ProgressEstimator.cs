@@ -32,9 +32,9 @@ namespace ProgressReporting
 		private const string SaveReportInWORDMoveToReportStageMessage =
 			"Добавляем расходы по объявлениям ЕФРСБ";
 
-		public int Progress { get; private set; }
+		public int Progress { get { return ProgressValue; } }
 
-		public long RemainTime { get; private set; }
+		public long RemainTime { get { return RemainTicks; } }
 
         public ProgressEstimator(int proceduresNum)
         {
