@@ -75,6 +75,19 @@ namespace valvinia.Tests
             Assert.Equal(new[] { "Петров", "Смирнова" }, host.SentFor.OrderBy(n => n));
         }
 
+        [Fact]
+        public void Renaming_the_debtor_with_a_court_act_but_no_agreement_renames_the_act_path()
+        {
+            var model = new DebtorInfoModel { FullName = "Иванов Иван Иванович", ProcedureActPath = Path.Combine(m_dir, "Иванов Иван Иванович.docx") };
+            var host = new ObledorHost { Debtor = new РеквизитыДолжника { Фамилия = "Петров", Имя = "Иван", Отчество = "Иванович" } };
+            var bridge = new DebtorInfoExternal(model, host) { View = new DirectView() };
+
+            var edited = Newtonsoft.Json.JsonConvert.DeserializeObject<DebtorInfoModel>(bridge.EditDebtorAsync(Newtonsoft.Json.JsonConvert.SerializeObject(model)).Result);
+
+            Assert.Equal(Path.Combine(m_dir, "Петров Иван Иванович.docx"), edited.ProcedureActPath);
+            Assert.Null(edited.AccountAgreementPath);
+        }
+
         /// <summary>The dialog as the bridge uses it, running its calls at once.</summary>
         class DirectView : IWebForm
         {
@@ -114,7 +127,8 @@ namespace valvinia.Tests
         public УчетныеДанныеЕЛК Редактировать_данные_ЕЛК(string managerId) => throw new NotSupportedException();
         public РеквизитыАУ Редактировать_Реквизиты_АУ(string managerId) => throw new NotSupportedException();
         public string Добавить_Копию_Паспорта_Должника(string manprocId) => throw new NotSupportedException();
-        public РеквизитыДолжника Редактировать_Реквизиты_Должника(string debtorId) => throw new NotSupportedException();
+        public РеквизитыДолжника Debtor;
+        public РеквизитыДолжника Редактировать_Реквизиты_Должника(string debtorId) => Debtor ?? throw new NotSupportedException();
         public РеквизитыПроцедуры Редактировать_Реквизиты_Процедуры(string manprocId) => throw new NotSupportedException();
         public РеквизитыПроцедуры Получить_актуальные_данные_процедуры(string manprocId) => throw new NotSupportedException();
         public РеквизитыПроцедуры Дополнить_процедуру(РеквизитыПроцедуры model) => throw new NotSupportedException();

@@ -78,11 +78,11 @@ namespace qualavik.obledor.Forms
                     return null;
                 DebtorInfoMapper.FillDebtorInfo(Model, debtor);
                 // Attached document paths contain the debtor's name, so a rename is reflected in
-                // them; AccountAgreementPath must be non-null whenever a court act path exists.
+                // them; AccountAgreementPath may be null even when a court act path exists.
                 if (fullName != Model.FullName && !string.IsNullOrEmpty(Model.ProcedureActPath))
                 {
                     Model.ProcedureActPath = Model.ProcedureActPath.Replace(fullName, Model.FullName);
-                    Model.AccountAgreementPath = Model.AccountAgreementPath.Replace(fullName, Model.FullName);
+                    Model.AccountAgreementPath = Model.AccountAgreementPath?.Replace(fullName, Model.FullName);
                 }
                 return JsonConvert.SerializeObject(Model);
             });
