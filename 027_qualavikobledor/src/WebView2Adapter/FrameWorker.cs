@@ -135,7 +135,7 @@ namespace qualavik.obledor.WebView2Adapter
                 return "file://";
             }
 
-            return $"{uri.Scheme}://{uri.Host}";
+            return $"{uri.Scheme}://{uri.Authority}";
         }
 
         /// <summary>
