@@ -59,8 +59,9 @@ namespace qualavik.obledor.WebView2Adapter
                 }
 
                 // Everything else becomes a single-quoted JS string; line breaks and quotes are
-                // escaped so the literal cannot end early. Backslashes are not escaped.
+                // escaped so the literal cannot end early. Backslashes are escaped first.
                 string oStr = arg.ToString()
+                    .Replace("\\", "\\\\")
                     .Replace("\r", "\\r")
                     .Replace("\n", "\\n")
                     .Replace("\"", "\\\"")
