@@ -559,7 +559,7 @@ namespace GARTARO.WebView2Adapter
                 {
                     // The environment is started with SmartScreen protection disabled through a
                     // command-line feature flag; the crash recovery path in
-                    // CoreWebView2_ProcessFailed creates its environment without these options.
+                    // CoreWebView2_ProcessFailed creates its environment with the same options.
                     var options = new CoreWebView2EnvironmentOptions("--disable-features=msSmartScreenProtection");
 
                     // The environment is bound to this instance's user data folder, which Dispose
@@ -622,6 +622,8 @@ namespace GARTARO.WebView2Adapter
         /// </summary>
         private async void webViewBrowser_CoreWebView2InitializationCompleted(object sender, CoreWebView2InitializationCompletedEventArgs e)
         {
+            if (!e.IsSuccess)
+                return;
             _log.InfoFormat("WebView2 Runtime Version: {0}", webViewBrowser.CoreWebView2.Environment.BrowserVersionString);
 
             InitBrowserSettings();
@@ -953,8 +955,17 @@ namespace GARTARO.WebView2Adapter
             webViewBrowser.CoreWebView2InitializationCompleted += webViewBrowser_CoreWebView2InitializationCompleted;
 
             //Создаем WebView2
-            var environment = await CoreWebView2Environment.CreateAsync(userDataFolder: _userDataDir);
-            await webViewBrowser.EnsureCoreWebView2Async(environment);
+            try
+            {
+                var options = new CoreWebView2EnvironmentOptions("--disable-features=msSmartScreenProtection");
+                var environment = await CoreWebView2Environment.CreateAsync(userDataFolder: _userDataDir, options: options);
+                await webViewBrowser.EnsureCoreWebView2Async(environment);
+            }
+            catch (Exception ex)
+            {
+                _log.Error("Не удалось восстановить браузер WebView2 после сбоя процесса.", ex);
+                return;
+            }
 
             //Запоминаем ID процесса для последующего удаления кэша браузера (если будет необходимость)
             _browserProcessID = webViewBrowser.CoreWebView2.BrowserProcessId;
