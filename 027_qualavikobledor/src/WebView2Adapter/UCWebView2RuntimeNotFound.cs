@@ -86,11 +86,15 @@ namespace qualavik.obledor.WebView2Adapter
         /// </summary>
         private void lnkWebViewRuntime_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            // Only links that carry LinkData open a page; clicks on areas added without data are
-            // ignored.
+            // Links that carry LinkData open their own page; clicks on areas added without data
+            // open Url.
             if (e.Link?.LinkData != null)
             {
                 OpenUrl(e.Link.LinkData.ToString());
+            }
+            else
+            {
+                OpenUrl(Url);
             }
         }
 
