@@ -105,9 +105,9 @@ namespace GALRIRIX.Economic.Import.CSVTools
 		///<returns>trimmed data between defined separators</returns>
 		public string GetText(int row, int col)
 		{
-			// The bounds test uses '>' on the row and column, so an index equal to Rows or Columns
-			// passes here and fails only in the list indexer.
-			if( row > this.Rows || col > this.Columns )
+			// The bounds test rejects negative indices and any index equal to or above Rows or
+			// Columns.
+			if( row < 0 || col < 0 || row >= this.Rows || col >= this.Columns )
 				throw new CSVException("Cached Database index out of range: (maxR="+(this.Rows)+",maxC="+(this.Columns)+")");
 
 			// This uses the same row-major layout as GetRow.
