@@ -20,6 +20,10 @@ namespace GALRIRIX.Economic.Import.CSV_AO
         /// </summary>
         private int roset = 0;
         /// <summary>
+        /// Stream position of the first data byte, after any byte order mark that was skipped.
+        /// </summary>
+        private long dataStart = 0;
+        /// <summary>
         /// Init reader.
         /// </summary>
         /// <param name="file">Full Path to file</param>
@@ -82,8 +86,9 @@ namespace GALRIRIX.Economic.Import.CSV_AO
                     break;
                 }
             }
+            dataStart = fi.BaseStream.Position;
 
-            // Count_Line moves the position back to 0, so the stream is read again from its start.
+            // Count_Line moves the position back to the data start, so the stream is read again from its start.
             Count_Line();
             
             this.FloodDelimiter = properties.FloodDelimiter;
@@ -98,7 +103,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
             // because StreamReader has already buffered characters; DiscardBufferedData drops
             // them.
             this.colheads = ReadLine(fi.ReadLine());
-            fi.BaseStream.Position = 0;
+            fi.BaseStream.Position = dataStart;
             fi.DiscardBufferedData();
 
 
@@ -151,7 +156,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
         {
             // The rewind does not call DiscardBufferedData, so text already buffered by an earlier
             // read can still be returned first.
-            this.fi.BaseStream.Position = 0;
+            this.fi.BaseStream.Position = dataStart;
             // FromRow is treated as 0-based: FromRow 2 starts at the file's third line.
             this.StartWithLineNumber = FromRow + 1;
 
@@ -210,7 +215,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
         private void Count_Line()
         {
             int tmpi = 0;
-            fi.BaseStream.Position = 0;
+            fi.BaseStream.Position = dataStart;
             while (!fi.EndOfStream)
             {
 
@@ -220,7 +225,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
                     tmpi++;
                 }
             }
-            fi.BaseStream.Position = 0;
+            fi.BaseStream.Position = dataStart;
             this.roset = tmpi;
         }
 
@@ -260,7 +265,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
                     for (i = i + 1; ; i++)
                     {
                         //sometimes smbd does not close conditional field
-                        if (data.Length - 1 == i) break;
+                        if (data.Length - 1 <= i) { i = data.Length - 1; break; }
                         if (data[i] == LimiterString && data[i + 1] == Delimiter) break;
                         if (data[i] == LimiterString && data[i + 1] == LimiterString) {sb.Append(LimiterString);i++; }
                         else sb.Append(data[i]);
