@@ -442,6 +442,7 @@ namespace GALRIRIX.Economic.Import
         static bool stop;
         static ISource fragment_source;
         static DataTable fragment_table;
+        static Exception fragment_error;
         static int fragment_limit;
         public const int MaxRowInTable = 50;
         /// <summary>
@@ -451,6 +452,13 @@ namespace GALRIRIX.Economic.Import
         /// </summary>
         public static void FillDataTableFragment(ISource source, DataTable table, int MaxRowInTable)
         {
+            // A fill started earlier (reached again through DoEvents) is allowed to finish first.
+            while (stop)
+            {
+                Thread.Sleep(10);
+                Application.DoEvents();
+            }
+            fragment_error = null;
             stop = true;
             fragment_source = source; 
             fragment_table = table;
@@ -464,6 +472,10 @@ namespace GALRIRIX.Economic.Import
             }
             fragment_source = null;
             fragment_table = null;
+            Exception error = fragment_error;
+            fragment_error = null;
+            if (error != null)
+                throw error;
         }
 
         public static void FillDataTableFragment_Threaded()
@@ -498,6 +510,8 @@ namespace GALRIRIX.Economic.Import
                 }catch (DuplicateNameException ex) {
                     log.Error(ex);
                     MessageBox.Show("Заголовки колонок в таблице дублируются!\n", "Не корректные данные", MessageBoxButtons.OK, MessageBoxIcon.Stop);
+                }catch (Exception ex) {
+                    fragment_error = ex;
                 }
             } finally
             {
