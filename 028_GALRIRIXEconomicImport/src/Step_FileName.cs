@@ -385,8 +385,9 @@ namespace GALRIRIX.Economic.Import
         #region события
         private void Step_FileName_Enter(object sender, System.EventArgs e)
         {
-            // The file dialog opens every time the step receives focus.
-            BrowseFileName();
+            // The file dialog opens every time the step receives focus with a file source type.
+            if (SelectedTypeSpecification is FileTypeSpecification)
+                BrowseFileName();
         }
 
         private void btnChooseFile_Click(object sender, System.EventArgs e)
@@ -475,10 +476,10 @@ namespace GALRIRIX.Economic.Import
                 {
                     FileTypeSpecification fts = (FileTypeSpecification)ts;
                     // Switches the source type to the one whose extension matches the typed file,
-                    // only when it differs from the current one. The cast assumes the current
-                    // selection is a FileTypeSpecification.
+                    // only when it differs from the current one or the current one is not a file type.
                     if (sourceExtension == fts.Extension &&
-                        ((FileTypeSpecification)cboxSourceType.SelectedItem).Extension != fts.Extension)
+                        (!(cboxSourceType.SelectedItem is FileTypeSpecification) ||
+                        ((FileTypeSpecification)cboxSourceType.SelectedItem).Extension != fts.Extension))
                     {
                         cboxSourceType.SelectedItem = fts;
                         break;
@@ -695,9 +696,9 @@ namespace GALRIRIX.Economic.Import
         #endregion
         public void LoadSettings(SettingsBase settings)
         {
-            // The login name is taken from SelectedStoredSettings, not from the settings argument,
-            // and the password is always cleared.
-            this.LoginName = SelectedStoredSettings.login_name;
+            // The login name is taken from the settings argument, and the password is always
+            // cleared.
+            this.LoginName = settings.login_name;
             this.Password = string.Empty;
             
             this.EnableForChangeFileType();
