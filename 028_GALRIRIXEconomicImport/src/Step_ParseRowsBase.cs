@@ -337,6 +337,7 @@ namespace GALRIRIX.Economic.Import
             catch (Exception ex)
             {
                 Console.WriteLine(ex.ToString());
+                MessageBox.Show(ex.Message);
             }
         }
 
@@ -360,6 +361,8 @@ namespace GALRIRIX.Economic.Import
 
         private bool FillDataTable_IsFinish = false;
 
+        private Exception m_fillError;
+
         /// <summary>
         /// Blocks the UI thread until the worker clears FillDataTable_IsFinish, pumping messages
         /// every 10 ms so the waiter stays responsive. Events handled during DoEvents can re-enter
@@ -376,6 +379,7 @@ namespace GALRIRIX.Economic.Import
             this.m_source = source;
             this.m_table1 = table;
             this.m_LineNo = LineNo;
+            this.m_fillError = (Exception) null;
             new Thread(new ThreadStart(this.FillDataTable_Threaded)).Start();
             while (this.FillDataTable_IsFinish)
             {
@@ -384,9 +388,12 @@ namespace GALRIRIX.Economic.Import
             }
             this.m_source = (ISource) null;
             this.m_table1 = (DataTable) null;
-            if (this.StepAssembly == null)
-                return;
-            this.StepAssembly.HideWaiter();
+            if (this.StepAssembly != null)
+                this.StepAssembly.HideWaiter();
+            Exception fillError = this.m_fillError;
+            this.m_fillError = (Exception) null;
+            if (fillError != null)
+                throw new InvalidOperationException(fillError.Message, fillError);
         }
 
         /// <summary>
@@ -416,6 +423,10 @@ namespace GALRIRIX.Economic.Import
                     if (this.m_onlyBlock && this.m_table1.Rows.Count >= this.ROWS_PER_BLOCK)
                         break;
                 }
+            }
+            catch (Exception ex)
+            {
+                this.m_fillError = ex;
             }
             finally
             {
@@ -517,6 +528,8 @@ namespace GALRIRIX.Economic.Import
 
         private void btnApproveAll_Click(object sender, EventArgs e)
         {
+            if (this.FillDataTable_IsFinish)
+                return;
             int num = this.ApproveAll();
             this.SetAllRowsStatus();
             this.grid.Refresh();
@@ -776,6 +789,8 @@ namespace GALRIRIX.Economic.Import
 
         private void btnOkAll_Click(object sender, EventArgs e)
         {
+            if (this.FillDataTable_IsFinish)
+                return;
             this.DoOkAll();
             // After auto-import, the wizard moves to its next step when hosted in an
             // IStepAssembly.
