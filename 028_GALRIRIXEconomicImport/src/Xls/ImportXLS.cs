@@ -309,14 +309,22 @@ namespace GALRIRIX.Economic.Import.Xls
         public TableConnection( string FileName )
         {
             excel = new ExcelApplication();
-            using (excel.BookmarkThreadCulture())
+            try
             {
-                excel.DisplayAlerts = false;
+                using (excel.BookmarkThreadCulture())
+                {
+                    excel.DisplayAlerts = false;
                 
-                log.Info(string.Format("open \"{0}\"", FileName));
+                    log.Info(string.Format("open \"{0}\"", FileName));
 
-                using (ExcelWorkbooks workbooks = excel.Workbooks())
-                    workbook = workbooks.OpenWorkbook(FileName);
+                    using (ExcelWorkbooks workbooks = excel.Workbooks())
+                        workbook = workbooks.OpenWorkbook(FileName);
+                }
+            }
+            catch
+            {
+                Dispose();
+                throw;
             }
         }
 
