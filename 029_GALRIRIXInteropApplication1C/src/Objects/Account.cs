@@ -133,8 +133,8 @@ namespace GALRIRIX.Interop.Application1C.Objects {
 		}
 
 		public int Level() {
-			// Unboxing cast: throws InvalidCastException unless the returned value is a boxed int.
-			return (int)InvokeMethod("Level");
+			// Convert.ToInt32 accepts any numeric type the call returns.
+			return Convert.ToInt32(InvokeMethod("Level"));
 		}
 
 		public IAccount CurAccount() {
@@ -146,7 +146,7 @@ namespace GALRIRIX.Interop.Application1C.Objects {
 		}
 
 		public int SelectGroup(bool Flag) {
-			return (int)InvokeMethod("SelectGroup",TypesUtils.BoolToDouble(Flag));
+			return Convert.ToInt32(InvokeMethod("SelectGroup",TypesUtils.BoolToDouble(Flag)));
 		}
 
 		public bool BelongsToGroup(IAccount Account) {
