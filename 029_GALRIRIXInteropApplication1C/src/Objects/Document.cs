@@ -59,7 +59,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		}
 		public bool FindByNum(string Number, DateTime Date)
 		{
-			return TypesUtils.DoubleToBool(InvokeMethod("FindDocument",Number,Date));
+			return TypesUtils.DoubleToBool(InvokeMethod("FindByNum",Number,Date));
 		}
 		public object GetAttrib(string Name)
 		{
