@@ -137,11 +137,11 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		}
 		public IOperation Entry(params object [] args)
 		{
-			return (IOperation)new Operation(this).Update(InvokeMethod("GetEntryByNumber",args));
+			return GetEntryByNumber(args) ? this : null;
 		}
 		public int EntryNumber()
 		{
-			return (int)InvokeMethod("EntryNumber");
+			return (int)(double)InvokeMethod("EntryNumber");
 		}
 		public IChartOfAccounts ChartOfAccounts()
 		{
@@ -149,7 +149,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		}
 		public int CorrespondenceNumber()
 		{
-			return (int)InvokeMethod("CorrespondenceNumber");
+			return (int)(double)InvokeMethod("CorrespondenceNumber");
 		}
 		public bool ComplexEntry()
 		{
@@ -157,7 +157,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		}
 		public int DocLineNum()
 		{
-			return (int)InvokeMethod("DocLineNum");
+			return (int)(double)InvokeMethod("DocLineNum");
 		}
 		public string EntryPresentation(int Flag)
 		{
@@ -185,7 +185,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		}
 		public void Delete(int Flag)
 		{
-			InvokeMethod("Delete");
+			InvokeMethod("Delete",Flag);
 		}
 		public bool DeleteMark()
 		{
