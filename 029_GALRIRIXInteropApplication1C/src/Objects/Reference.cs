@@ -58,7 +58,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		}
 		public int Level()
 		{
-			return (int)InvokeMethod("Level");
+			return Convert.ToInt32(InvokeMethod("Level"));
 		}
 		public bool IsGroup()
 		{
@@ -102,7 +102,10 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		}
 		public bool FindByDescr(string Description, params object [] Args)
 		{
-			return TypesUtils.DoubleToBool(InvokeMethod("FindByDescr",Description,Args));
+			object [] allArgs = new object[Args.Length + 1];
+			allArgs[0] = Description;
+			Args.CopyTo(allArgs, 1);
+			return TypesUtils.DoubleToBool(InvokeMethod("FindByDescr",allArgs));
 		}
 		public bool FindByAttribute(string NameAttribute,object Value,bool FlagGlobalSearch)
 		{
