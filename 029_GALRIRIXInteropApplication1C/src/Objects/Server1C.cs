@@ -18,7 +18,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		}
 
 		/// <summary>
-		/// The launch string is the connection string followed by "/m " when Monopoly is set. An
+		/// The launch string is the connection string followed, after a space, by "/m " when Monopoly is set. An
 		/// empty or null connection string adds nothing. When ShowSplash is false the third
 		/// argument is "no_splash_show".
 		/// </summary>
@@ -31,6 +31,8 @@ namespace GALRIRIX.Interop.Application1C.Objects
 			}
 			if(Monopoly)
 			{
+				if(programm.Length>0)
+					programm.Append(' ');
 				programm.Append("/m ");
 			}
 			bool Connect=(bool)InvokeMethod("Initialize", RMTrade, programm.ToString(), ShowSplash ? "" : "no_splash_show");
