@@ -31,14 +31,15 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		/// </summary>
 		public override bool Initialize(bool ShowSplash, bool Monopoly, string ConnectionString)
 		{
-			m_Value = InvokeMethod("Connect", ConnectionString);
-			bool connect = m_Value != null;
+			object connection = InvokeMethod("Connect", ConnectionString);
+			bool connect = connection != null;
 			if(!connect)
 			{
 				System.Runtime.InteropServices.Marshal.ReleaseComObject(m_Value);
 				GC.Collect();
 				GC.SuppressFinalize(this);
 			}
+			m_Value = connection;
 			return connect;
 		}
 		/// <summary>
