@@ -428,7 +428,8 @@ namespace App.Http
                 
                 // The first row of an index fixes its name, table and null handling; later rows
                 // only add columns, in row order.
-                if (!indexDict.ContainsKey(schemaRow[StringTable.CachedString319()].ToString()))
+                string indexKey = tableName + "\0" + indexName;
+                if (!indexDict.ContainsKey(indexKey))
                 {
                     index = new DbRepair.SchemaCompare.Models.DbIndex();
                     index.Name = indexName;
@@ -448,11 +449,11 @@ namespace App.Http
 
                     index.Columns = lstColumn;
 
-                    indexDict.Add(indexName, index);
+                    indexDict.Add(indexKey, index);
                 }
                 else
                 {
-                    index = indexDict[indexName];
+                    index = indexDict[indexKey];
                     (index.Columns as List<DbRepair.SchemaCompare.Models.DbIndexColumn>).Add(new DbRepair.SchemaCompare.Models.DbIndexColumn() { Name = column, IsAscendingSorting = isAscendingSorting });
                 }
             }
