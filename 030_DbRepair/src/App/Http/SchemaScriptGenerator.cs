@@ -100,7 +100,7 @@ namespace App.Http
                         // A string that is all digits, parses as a bool, or matches the expression
                         // pattern is written unquoted, so numbers and expressions are not turned
                         // into text literals.
-                        if (quote && this.IsNumeric(text))
+                        if (quote && text.Length > 0 && this.IsNumeric(text))
                         {
                             quote = false;
                         }
@@ -185,6 +185,7 @@ namespace App.Http
                 if (index + 1 < keys.Length)
                 {
                     builder.AppendLine(StringTable.CachedString356());
+                    builder.Append(StringTable.CachedString357());
                 }
             }
         }
