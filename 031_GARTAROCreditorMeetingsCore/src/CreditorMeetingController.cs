@@ -61,9 +61,8 @@ namespace GARTARO.CreditorMeetings.Core
         // O - запрашиваем DS из кэша
         private CreditorMemberDS GetFromCacheByMeetingId(Guid meetingId, DateTime? date)
         {
-            // The cache key is the meeting id alone, so a second call with another date within the
-            // sliding minute gets the data set built for the first date.
-            CreditorMemberDS ds = (CreditorMemberDS)this._memberCache.GetOrCreate(meetingId.ToString(), date, FillMethod);
+            // The cache key holds the meeting id and the date, so each date gets its own data set.
+            CreditorMemberDS ds = (CreditorMemberDS)this._memberCache.GetOrCreate(meetingId.ToString() + "|" + (date.HasValue ? date.Value.Ticks.ToString() : ""), date, FillMethod);
             return ds;
         }
 

@@ -90,4 +90,18 @@ public class MeetingMembersTests : IClassFixture<SchemaDatabase>
             Assert.True(members.Single(m => m.Id == _unsecured).IsChecked);
         }
     }
+
+    [Fact]
+    public void A_second_date_for_the_same_meeting_counts_the_claims_filed_by_that_date()
+    {
+        using (var conn = _db.Open())
+        {
+            var controller = new CreditorMeetingController(conn, false, _manproc, _meeting);
+            var meeting = Guid.NewGuid();
+            controller.GetVoteMembers(meeting, _meeting);
+            var later = controller.GetVoteMembers(meeting, _meeting.AddDays(10)).Cast<CreditorMember>();
+
+            Assert.Equal(1400m, later.Single(m => m.Id == _unsecured).ClaimSum.NotDeposit);
+        }
+    }
 }
