@@ -283,6 +283,8 @@ namespace AccountActions
       {
         finishDate = Convert.ToDateTime(procedureInfo.FinishDate);
       }
+      else
+        return;
 
       // Если процедура закрыта в том же месяце что и введена, то авторасчет не производится
       if (beginDate.Year == finishDate.Year && beginDate.Month == finishDate.Month)
