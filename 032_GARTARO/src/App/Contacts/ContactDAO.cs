@@ -363,7 +363,7 @@ namespace App.Contacts
         public string GetFeeDescription(Guid manProcId)
         {
             // The procedure type id is compared as its ToString() form, which is lowercase, so the
-            // "0000000A" case never matches and that type falls to the default text.
+            // case labels are written in lowercase.
             switch (manProcId.ToString())
             {
                 case "00000005-0000-0000-0000-000000000000":
@@ -376,7 +376,7 @@ namespace App.Contacts
                     return "Вознаграждение конкурсного управляющего";
                 case "00000009-0000-0000-0000-000000000000":
                     return "Вознаграждение финансового управляющего";
-                case "0000000A-0000-0000-0000-000000000000":
+                case "0000000a-0000-0000-0000-000000000000":
                     return "Вознаграждение финансового управляющего";
                 default:
                     // Any unlisted procedure type gets the competition manager's fee wording.
