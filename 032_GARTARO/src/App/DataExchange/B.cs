@@ -5,6 +5,7 @@ using GARTARO.Data.CS.CourtContact.Model;
 using App.DataExchange;
 using System;
 using System.Data;
+using System.Data.Common;
 using System.Linq;
 using System.Text;
 
@@ -122,6 +123,11 @@ namespace App.DataExchange
                     Common.AddParameterWithSize(dbCommand, "@number_prefix", DbType.String, 255, "number_prefix");
                     Common.AddParameterWithSize(dbCommand, "@shortname", DbType.String, 0, "shortname");
                     IDbDataAdapter dbDataAdapter = Common.CreateDataAdapter(_connection);
+                    DataAdapter dataAdapter = dbDataAdapter as DataAdapter;
+                    if (dataAdapter != null)
+                    {
+                        dataAdapter.AcceptChangesDuringUpdate = false;
+                    }
                     // The adapter writes to the dataset's "Court" table, the name LoadCourts
                     // fills.
                     dbDataAdapter.TableMappings.Add("Table", "Court");
@@ -130,6 +136,7 @@ namespace App.DataExchange
                     // set; a modified or deleted row would make the adapter throw.
                     dbDataAdapter.Update(eColumn);
                     dbTransaction.Commit();
+                    eColumn.Court.AcceptChanges();
                     return eColumn;
                 }
             }
