@@ -778,7 +778,7 @@ namespace App.DataExchange
                 item.BankName = row._bank_name;
 
                 int accountType = 0;
-                if (!row.Isdeptor_account_idNull())
+                if (!row.Isaccount_typeNull())
                 {
                     accountType = (int)row.account_type;
                 }

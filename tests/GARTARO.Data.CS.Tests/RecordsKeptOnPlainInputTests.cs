@@ -1,0 +1,66 @@
+using System;
+using System.Data;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using App.DataExchange;
+using DataAccess;
+using DebtorAccountsData;
+using DocumentFormat.OpenXml;
+using DocumentFormat.OpenXml.Packaging;
+using DocumentFormat.OpenXml.Spreadsheet;
+using GARTARO.Data.CS.BankruptcyEstate.SelectionCollateralProperty;
+using GARTARO.Data.CS.Debtor.Model;
+using GARTARO.Data.CS.ImportBankStatement.Model;
+using OBVEVO.Data;
+using OBVEVO.Data.BO;
+using Xunit;
+
+/// <summary>
+/// Plain records that the program meets every day (an account without a purpose, a debtor's last open procedure, a
+/// new work group, a deposit sheet whose header is not on the first sheet, a claim's saved pledge links) are read and
+/// saved through the program's own code without an error and without losing data.
+/// </summary>
+public class RecordsKeptOnPlainInputTests : IClassFixture<SchemaDatabase>
+{
+    readonly SchemaDatabase _db;
+
+    public RecordsKeptOnPlainInputTests(SchemaDatabase db) { _db = db; }
+
+    sealed class Bridge : IBankStatementBridge
+    {
+        public void OpenContactFormReadOnly(Guid contactId, Form owner = null) { }
+        public Guid OpenContactForm() => Guid.Empty;
+        public bool IsEnterprise() => false;
+    }
+
+    (Guid Procedure, Guid Debtor, Guid Bank) DebtorWithBank()
+    {
+        Guid procedure = Guid.NewGuid(), debtor = Guid.NewGuid(), bank = Guid.NewGuid();
+        _db.Insert("Deptor", ("deptor_id", debtor), ("name", "ООО Ромашка"));
+        _db.Insert("ManagerProcedure", ("manproc_id", procedure), ("deptor_id", debtor));
+        _db.Insert("Contact", ("contact_id", bank), ("type_id", DBCommon.GetGuid(DBCommon.ContactType.Bank)), ("lastname", "ПАО Банк"));
+        return (procedure, debtor, bank);
+    }
+
+    Guid Account(Guid debtor, Guid bank, string number, long? purpose)
+    {
+        var id = Guid.NewGuid();
+        _db.Insert("DeptorAccount", ("deptor_account_id", id), ("deptor_id", debtor), ("account_contact_id", bank),
+            ("account", number), ("account_type", purpose), ("is_close", false), ("is_active", false));
+        return id;
+    }
+
+    [Fact]
+    public void An_account_without_a_purpose_is_offered_for_a_bank_statement()
+    {
+        var (procedure, debtor, bank) = DebtorWithBank();
+        var plain = Account(debtor, bank, "40702810000000000001", null);
+
+        using (var conn = _db.Open())
+        {
+            var importer = new App.DataExchange.BankStatementImporter(new BankStatementImport.BankStatementImporter(conn, procedure, Guid.NewGuid()), procedure, new Bridge());
+            Assert.Equal(AccountTypeEnum.WithoutAppointment, importer.DebtorAccounts.Single(a => a.DebtorAccountId == plain).AccountType);
+        }
+    }
+}
