@@ -172,11 +172,11 @@ namespace App.DataExchange {
 		private List<Maintenance.ClosingProcedureInfo> GetPageOleDb(int offset, int maxCount, Guid? manager) {
 			StringBuilder sqlCommand = new StringBuilder();
 			// OleDb paging without OFFSET: the inner query takes the first offset+limit ids
-			// ordered by name ascending. The outer query keeps the last limit of them by ordering
-			// descending with TOP, and the result is then reversed. Example: offset 20, limit 10
-			// takes the first 30 ids, keeps the last 10, and returns rows 21–30 in ascending
-			// order.
-			sqlCommand.AppendFormat("SELECT TOP {0} ", maxCount);
+			// ordered by name ascending. The outer query returns them ordered descending, the
+			// first offset of them in name order are dropped, and the result is then reversed.
+			// Example: offset 20, limit 10 takes the first 30 ids, drops the first 20, and returns
+			// rows 21–30 in ascending order.
+			sqlCommand.Append("SELECT ");
 			sqlCommand.Append("MP.manproc_id, MP.gartaro_procedure_switch_date, D.name, P.shortname ");
 			sqlCommand.AppendLine("FROM ((ManagerProcedure MP ");
 			sqlCommand.AppendLine("INNER JOIN Deptor D ON D.deptor_id = MP.deptor_id) ");
@@ -209,6 +209,7 @@ namespace App.DataExchange {
 					Common.AddTypedParameter(cmd, "@manager_id", DbType.Guid, manager.Value);
 				using(IDataReader reader = cmd.ExecuteReader()) {
 					List<Maintenance.ClosingProcedureInfo> res = ReadProcedures(reader);
+					res.RemoveRange(Math.Max(res.Count - offset, 0), Math.Min(offset, res.Count));
 					// The query returned the page in descending order. Reversing restores
 					// ascending order by name.
 					res.Reverse();
