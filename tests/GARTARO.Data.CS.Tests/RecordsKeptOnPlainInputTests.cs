@@ -63,4 +63,56 @@ public class RecordsKeptOnPlainInputTests : IClassFixture<SchemaDatabase>
             Assert.Equal(AccountTypeEnum.WithoutAppointment, importer.DebtorAccounts.Single(a => a.DebtorAccountId == plain).AccountType);
         }
     }
+
+    /// <summary>The debtor accounts tab as the purpose editor sees it: editing is allowed, nothing else is asked.</summary>
+    sealed class Tab : IDebtorAccountsTabContext, IDebtorAccountsTabBridge
+    {
+        public IDbConnection Conn { get; set; }
+        public Guid ManprocId { get; set; }
+        public Guid DebtorId { get; set; }
+        public Guid ProcedureType { get; set; }
+        public IDebtorAccountsTabBridge TabBridge => this;
+        public DeptorAccountDS DebtorAccountDS { get; set; }
+        public ContactDS BankContactDS { get; set; }
+        public Form ParentForm => null;
+        public bool CheckEditUserAccess(IWin32Window parentForm) => true;
+        public bool CheckCreateUserAccess(IWin32Window parentForm) => throw new NotSupportedException();
+        public bool CheckDeleteUserAccess(IWin32Window parentForm) => throw new NotSupportedException();
+        public IDebtorAccountBridge GetDebtorAccountBridge() => throw new NotSupportedException();
+        public string GetLicenseToken() => throw new NotSupportedException();
+        public DateTime GetMaxSupportDate() => throw new NotSupportedException();
+        public Guid GetCurrentAmaUserId() => throw new NotSupportedException();
+        public Guid GetCurrentManprocId() => throw new NotSupportedException();
+        public bool ShowDebtorBankCardsForm(Guid manprocId, Guid debtorId, Guid procedureTypeId, Form parentForm) => throw new NotSupportedException();
+        public bool ShowFormDebtorAccountOperations(Guid manprocId, Guid debtorId, Guid procedureTypeId, int requestType, Form parentForm) => throw new NotSupportedException();
+        public void ShowFormBankPacketRequest(Form parentForm) => throw new NotSupportedException();
+        public void EVRONOOpenExportForm(Form parentForm, Guid manprocId) => throw new NotSupportedException();
+    }
+
+    [Fact]
+    public void An_account_without_a_purpose_takes_its_first_purpose_beside_a_removed_account()
+    {
+        var (procedure, debtor, bank) = DebtorWithBank();
+        var removed = Account(debtor, bank, "40702810000000000002", 2);
+        var plain = Account(debtor, bank, "40702810000000000003", null);
+
+        using (var conn = _db.Open())
+        {
+            DB.g_Connection = conn;
+            try
+            {
+                // As on the tab: an account removed from the list stays in the table, marked deleted, until saved.
+                var tab = new Tab { ManprocId = procedure, DebtorId = debtor, DebtorAccountDS = DeptorAccountBO.GetByDeptorId(debtor) };
+                tab.DebtorAccountDS.DeptorAccount.Single(r => r.deptor_account_id == removed).Delete();
+                var editor = new DebtorAccountPurposeEditor(tab) { SelectedDebtorAccountId = plain };
+                Assert.True(editor.SetAccountPurpose((int)DBCommon.AccountTypeEnum.Main));
+            }
+            finally
+            {
+                DB.g_Connection = null;
+            }
+        }
+        Assert.Equal(1, Convert.ToInt32(_db.Scalar("SELECT account_type FROM DeptorAccount WHERE deptor_account_id = @p0", plain)));
+        Assert.Equal(0L, _db.Scalar("SELECT count(*) FROM DeptorAccount WHERE deptor_account_id = @p0", removed));
+    }
 }

@@ -35,7 +35,7 @@ namespace App.DataExchange
             if (!ViewState.TabBridge.CheckEditUserAccess(ViewState.ParentForm))
                 return false;
 
-            DeptorAccountDS.DeptorAccountRow deptorAccountRow = ViewState.DebtorAccountDS.DeptorAccount.FirstOrDefault(accountRow => accountRow.deptor_account_id == SelectedDebtorAccountId);
+            DeptorAccountDS.DeptorAccountRow deptorAccountRow = ViewState.DebtorAccountDS.DeptorAccount.FirstOrDefault(accountRow => accountRow.RowState != DataRowState.Deleted && accountRow.deptor_account_id == SelectedDebtorAccountId);
             if (deptorAccountRow == null)
                 return false;
 
@@ -130,14 +130,14 @@ namespace App.DataExchange
             // Blocks moving the deposits or pledges purpose away from this account when the
             // procedure's matching accounting group already has transactions and no other debtor
             // account keeps that purpose.
-            if (deptorAccountRow.account_type == 2 || deptorAccountRow.account_type == 3)
+            if (!deptorAccountRow.Isaccount_typeNull() && (deptorAccountRow.account_type == 2 || deptorAccountRow.account_type == 3))
             {
                 AccountingGroupsEnum deptorId = AccountingGroupsEnum.Makings;
                 if (deptorAccountRow.account_type == 3)
                     deptorId = AccountingGroupsEnum.Mortgage;
 
                 AccountDS.AccountRow accountRow = AccountBO.GetByGroupAndManprocId(ViewState.ManprocId, deptorId).Account.FirstOrDefault();
-                if (accountRow != null && AccountTransactionBO.CheckAccountTransactionsByAccountId(accountRow.account_id) && ViewState.DebtorAccountDS.DeptorAccount.Where(otherRow => otherRow.deptor_account_id != deptorAccountRow.deptor_account_id && otherRow.account_type == deptorAccountRow.account_type).ToList().Count == 0)
+                if (accountRow != null && AccountTransactionBO.CheckAccountTransactionsByAccountId(accountRow.account_id) && ViewState.DebtorAccountDS.DeptorAccount.Where(otherRow => otherRow.RowState != DataRowState.Deleted && !otherRow.Isaccount_typeNull() && otherRow.deptor_account_id != deptorAccountRow.deptor_account_id && otherRow.account_type == deptorAccountRow.account_type).ToList().Count == 0)
                 {
                     Alert.Info(ViewState.ParentForm, string.Format(message, deptorAccountRow.account_type == 2 ? "для Задатков" : "Залоговый"));
                     return false;
