@@ -20,7 +20,7 @@ namespace App.Procedures
             {
                 // Only confirmed incoming transfers to the first "main" account are listed, in
                 // payment-date order. With no main account the result is an empty array.
-                var incomes = AccountTransactionBO.GetIncomesTransferIsConfirmed(manprocId, accountDS.Account[0].account_id).AccountingAll.OrderBy(t => t.payment_date).ToList();
+                var incomes = AccountTransactionBO.GetIncomesTransferIsConfirmed(manprocId, accountDS.Account[0].account_id).AccountingAll.OrderBy(t => t.Ispayment_dateNull() ? (DateTime?)null : t.payment_date).ToList();
 
                 foreach (var row in incomes)
                 {
