@@ -98,8 +98,8 @@ namespace App.Procedures
                 var managerProcedure = ManagerProcedureBO.GetByManProcId(managerProcedureId).ManagerProcedure[0];
                 Guid deptorId = managerProcedure.deptor_id;
                 Guid procedure_id = managerProcedure.procedure_id;
-                // No report date is passed, so card statuses are not adjusted for a date and only
-                // accounts without an open date are listed.
+                // No report date is passed, so card statuses are not adjusted for a date and all
+                // accounts are listed.
                 return BuildDebtor(managerProcedureId, deptorId, procedure_id);
             }
             catch (Exception ex)
@@ -113,7 +113,10 @@ namespace App.Procedures
         {
             // If the registered address is empty, the text falls back to region2 as the actual
             // residence. If that is also null, a blank line is left for handwriting.
-            string address = StringUtils.Address(row.post_index, row.region1, row.city, row.a_address, StringUtils.AddressForm.Short);
+            string address = StringUtils.Address(row.Ispost_indexNull() ? null : row.post_index,
+                row.Isregion1Null() ? null : row.region1,
+                row.IscityNull() ? null : row.city,
+                row.Isa_addressNull() ? null : row.a_address, StringUtils.AddressForm.Short);
             if (string.IsNullOrEmpty(address))
             {
                 if (row.Isregion2Null())
@@ -234,8 +237,8 @@ namespace App.Procedures
             }
 
             // Accounts without an open date are always listed. Dated accounts are listed only if
-            // opened on or before reportDate, so with no report date only undated accounts appear.
-            foreach (var row in dt.DeptorAccount.Where(d => d.Isopen_dateNull() || (reportDate.HasValue && d.open_date <= reportDate.Value)))
+            // opened on or before reportDate, so with no report date all accounts appear.
+            foreach (var row in dt.DeptorAccount.Where(d => d.Isopen_dateNull() || !reportDate.HasValue || d.open_date <= reportDate.Value))
             {
                 var acctContactDS = ContactBO.GetById(row.account_contact_id);
                 // Contact[0] assumes every account row has an existing contact.
