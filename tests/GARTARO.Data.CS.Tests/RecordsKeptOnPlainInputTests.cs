@@ -115,4 +115,20 @@ public class RecordsKeptOnPlainInputTests : IClassFixture<SchemaDatabase>
         Assert.Equal(1, Convert.ToInt32(_db.Scalar("SELECT account_type FROM DeptorAccount WHERE deptor_account_id = @p0", plain)));
         Assert.Equal(0L, _db.Scalar("SELECT count(*) FROM DeptorAccount WHERE deptor_account_id = @p0", removed));
     }
+
+    [Fact]
+    public void Closing_the_debtors_last_open_procedure_closes_the_debtor()
+    {
+        Guid manager = Guid.NewGuid(), debtor = Guid.NewGuid(), type = Guid.NewGuid(), open = Guid.NewGuid();
+        _db.Insert("Manager", ("manager_id", manager), ("lastname", "Иванов"));
+        _db.Insert("Deptor", ("deptor_id", debtor), ("name", "ООО Лютик"));
+        _db.Insert("ProcedureList", ("procedure_id", type), ("shortname", "КП"));
+        _db.Insert("ManagerProcedure", ("manproc_id", Guid.NewGuid()), ("manager_id", manager), ("deptor_id", debtor), ("procedure_id", type), ("closed", true));
+        _db.Insert("ManagerProcedure", ("manproc_id", open), ("manager_id", manager), ("deptor_id", debtor), ("procedure_id", type), ("closed", false));
+
+        using (var conn = _db.Open())
+            new App.Procedures.ProcedureCloser(conn).CloseProcedure(open);
+
+        Assert.Equal(true, _db.Scalar("SELECT closed FROM Deptor WHERE deptor_id = @p0", debtor));
+    }
 }

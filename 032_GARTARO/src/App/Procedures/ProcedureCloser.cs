@@ -371,7 +371,7 @@ namespace App.Procedures
 					cmd.Transaction = transaction;
 
 					Common.AddTypedParameter(
-						cmd, "@closed", DbType.Boolean, true);
+						cmd, "@closed", DbType.Boolean, false);
 					Common.AddTypedParameter(
 						cmd, "@deptor_id", DbType.Guid, debtorId);
 
