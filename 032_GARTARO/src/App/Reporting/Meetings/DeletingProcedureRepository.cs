@@ -173,8 +173,13 @@ namespace App.Reporting.Meetings {
 		// возвращает: список записей записей ManagerProcedure
 		// filter - фильтр удаляемых процедур
 		private List<Maintenance.Models.DeletingProcedureInfo> GetPageOleDb(ProcedureListQuery filter) {
+			// The last page may hold fewer rows than the limit, so the outer TOP takes only the rows
+			// that lie past the offset.
+			int pageSize = Math.Min(filter.Limit, GetCount(filter.ManagerId) - filter.Offset);
+			if(pageSize <= 0)
+				return new List<Maintenance.Models.DeletingProcedureInfo>();
 			StringBuilder sqlCommand = new StringBuilder();
-			sqlCommand.AppendFormat("SELECT TOP {0} ", filter.Limit);
+			sqlCommand.AppendFormat("SELECT TOP {0} ", pageSize);
 			sqlCommand.AppendFormat("{0} ", columnsString);
 			sqlCommand.AppendLine("FROM ((ManagerProcedure MP ");
 			sqlCommand.AppendLine("INNER JOIN Deptor D ON D.deptor_id = MP.deptor_id) ");
