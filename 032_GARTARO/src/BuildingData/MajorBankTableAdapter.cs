@@ -89,7 +89,7 @@ namespace BuildingData
                     DataTable changes = dataSet.MajorBank.GetChanges(DataRowState.Added);
                     if (changes != null)
                     {
-                        _adapter.Update(changes.DataSet);
+                        _adapter.Update(new DataSet { Tables = { changes } });
                     }
                 }
             }
