@@ -59,6 +59,7 @@ namespace BuildingData
                         if (r.transaction_type != 3 || !(r.amount > 0))
                         {
                             var Назначения_платежей_на_ЕФРСБ = string.Empty;
+                            var category = r.IscategoryNull() ? string.Empty : r.category;
                             // Expenses in this category are stored under a differently worded key,
                             // so the report shows that wording as the expense kind.
                             if (!r.IscategoryNull() && r.category.Equals("Расходы на опубликование сообщений на ЕФРСБ"))
@@ -73,29 +74,29 @@ namespace BuildingData
                             }
                             else
                             {
-                                if (hashtable[r.category] != null)
-                                    ПолучитьСуммаПроцедура(r.category, Math.Abs(r.amount), hashtable);
+                                if (hashtable[category] != null)
+                                    ПолучитьСуммаПроцедура(category, Math.Abs(r.amount), hashtable);
                                 else
-                                    hashtable.Add(r.category, Math.Abs(r.amount));
+                                    hashtable.Add(category, Math.Abs(r.amount));
                             }
 
                             // targets holds one purpose per expense kind. As soon as two rows of
                             // the same kind have different subcategories, the purpose is cleared
                             // to empty.
-                            if (targets.ContainsKey(Назначения_платежей_на_ЕФРСБ.Equals(string.Empty) ? r.category : Назначения_платежей_на_ЕФРСБ))
+                            if (targets.ContainsKey(Назначения_платежей_на_ЕФРСБ.Equals(string.Empty) ? category : Назначения_платежей_на_ЕФРСБ))
                             {
-                                if (r.subcategory != targets[Назначения_платежей_на_ЕФРСБ.Equals(string.Empty) ? r.category : Назначения_платежей_на_ЕФРСБ])
-                                    targets[Назначения_платежей_на_ЕФРСБ.Equals(string.Empty) ? r.category : Назначения_платежей_на_ЕФРСБ] = string.Empty; // Цели меняются... пишем пустую
+                                if ((r.IssubcategoryNull() ? string.Empty : r.subcategory) != targets[Назначения_платежей_на_ЕФРСБ.Equals(string.Empty) ? category : Назначения_платежей_на_ЕФРСБ])
+                                    targets[Назначения_платежей_на_ЕФРСБ.Equals(string.Empty) ? category : Назначения_платежей_на_ЕФРСБ] = string.Empty; // Цели меняются... пишем пустую
                             }
                             else
                             {
                                 if (r.Issubcategory_idNull())
                                 {
-                                    targets.Add(Назначения_платежей_на_ЕФРСБ.Equals(string.Empty) ? r.category : Назначения_платежей_на_ЕФРСБ, string.Empty); // очень странный случай... когда у записи есть назначение платежа, но нет цели расходования
+                                    targets.Add(Назначения_платежей_на_ЕФРСБ.Equals(string.Empty) ? category : Назначения_платежей_на_ЕФРСБ, string.Empty); // очень странный случай... когда у записи есть назначение платежа, но нет цели расходования
                                 }
                                 else
                                 {
-                                    targets.Add(Назначения_платежей_на_ЕФРСБ.Equals(string.Empty) ? r.category : Назначения_платежей_на_ЕФРСБ, r.subcategory);
+                                    targets.Add(Назначения_платежей_на_ЕФРСБ.Equals(string.Empty) ? category : Назначения_платежей_на_ЕФРСБ, r.subcategory);
                                 }
                             }
 
