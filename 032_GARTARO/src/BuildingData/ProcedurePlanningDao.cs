@@ -527,6 +527,7 @@ namespace BuildingData
             // The fallback replaces only the MinValue marker, not a date that was actually
             // calculated.
             if (result == DateTime.MinValue && !IsEmptyDate(defaultDate)) { result = defaultDate.Value; }
+            if (result == DateTime.MinValue) { return null; }
 
             return result;
         }
