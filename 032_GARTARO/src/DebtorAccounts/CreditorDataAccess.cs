@@ -813,6 +813,9 @@ namespace DebtorAccounts
 			query.Append("SELECT claim_id FROM CreditorClaim CC ");
 			query.Append("INNER JOIN CreditorRegistry CR ON CR.registry_id = CC.registry_id ");
 			query.Append("WHERE CR.queue = @queue ");
+			query.Append("AND CR.manproc_id IN (SELECT CR2.manproc_id FROM CreditorClaim CC2 ");
+			query.Append("INNER JOIN CreditorRegistry CR2 ON CR2.registry_id = CC2.registry_id ");
+			query.Append("WHERE CC2.claim_id = @claim_id) ");
 			query.Append("ORDER BY CC.claim_date");
 			try
 			{
@@ -821,11 +824,12 @@ namespace DebtorAccounts
 				{
 					command.CommandText = query.ToString();
 					GARTARO.Data.CS.Common.AddTypedParameter(command, "@queue", System.Data.DbType.Int32, queue);
+					GARTARO.Data.CS.Common.AddTypedParameter(command, "@claim_id", System.Data.DbType.Guid, claimId);
 					using (System.Data.IDataReader reader = command.ExecuteReader())
 					{
 						System.Guid currentId = System.Guid.Empty;
 						// Counts rows in claim_date order up to and including the wanted claim, so
-						// the result is its 1-based position within the queue. If the claim is not
+						// the result is its 1-based position within the queue of its procedure. If the claim is not
 						// in the result, the count equals the number of rows read. It is 0 when
 						// the queue has no claims.
 						while (reader.Read() && currentId != claimId)
