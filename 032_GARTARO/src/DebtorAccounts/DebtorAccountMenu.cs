@@ -126,9 +126,10 @@ namespace DebtorAccounts
 		/// </summary>
 		private bool PreloadedOkDialogExist(AccountOperation olumncommitment_id)
 		{
-			// Only GetState and CloseAddAccounts are checked; every other operation passes.
+			// Only GetState, CloseAddAccounts and BlockAccounts are checked; every other operation passes.
 			if (olumncommitment_id != AccountOperation.GetState
-				&& olumncommitment_id != AccountOperation.CloseAddAccounts)
+				&& olumncommitment_id != AccountOperation.CloseAddAccounts
+				&& olumncommitment_id != AccountOperation.BlockAccounts)
 				return true;
 
 
