@@ -131,4 +131,23 @@ public class RecordsKeptOnPlainInputTests : IClassFixture<SchemaDatabase>
 
         Assert.Equal(true, _db.Scalar("SELECT closed FROM Deptor WHERE deptor_id = @p0", debtor));
     }
+
+    [Fact]
+    public void A_new_work_group_gives_the_administrator_full_access_and_the_others_none()
+    {
+        Guid admin = Guid.NewGuid(), clerk = Guid.NewGuid();
+        foreach (var (user, login) in new[] { (admin, "admin"), (clerk, "clerk") })
+            _db.Insert("UserList", ("user_id", user), ("login", login), ("password", ""), ("fullname", login), ("accesslevel", 1),
+                ("position", ""), ("email", ""), ("notify_about_task", false));
+        // The administrator holds the top role in the common work group.
+        _db.Insert("ProjectGroupUserRole", ("project_group_id", 1), ("user_id", admin), ("role_id", 1));
+
+        int group;
+        using (var conn = _db.Open())
+            group = new ProjectGroupService(conn).AssignUserAccessLevels("Отдел банкротства", string.Empty);
+
+        const string role = "SELECT role_id FROM ProjectGroupUserRole WHERE project_group_id = @p0 AND user_id = @p1";
+        Assert.Equal(1, _db.Scalar(role, group, admin));
+        Assert.Equal(5, _db.Scalar(role, group, clerk));
+    }
 }

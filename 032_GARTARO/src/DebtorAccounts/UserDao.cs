@@ -236,7 +236,10 @@ namespace DebtorAccounts
 				sbCommand.Append("UL.login, ");
 				sbCommand.Append("UL.password, ");
 				sbCommand.Append("UL.fullname, ");
-				sbCommand.Append("UL.position ");
+				sbCommand.Append("UL.position, ");
+				sbCommand.Append("UL.accesslevel, ");
+				sbCommand.Append("UL.email, ");
+				sbCommand.Append("UL.notify_about_task ");
 			}
 			else
 			{
@@ -245,7 +248,10 @@ namespace DebtorAccounts
 				sbCommand.Append("UL.[login], ");
 				sbCommand.Append("UL.[password], ");
 				sbCommand.Append("UL.[fullname], ");
-				sbCommand.Append("UL.[position] ");
+				sbCommand.Append("UL.[position], ");
+				sbCommand.Append("UL.[accesslevel], ");
+				sbCommand.Append("UL.[email], ");
+				sbCommand.Append("UL.[notify_about_task] ");
 			}
 			
 			sbCommand.Append("FROM ((UserList UL LEFT JOIN ProjectGroupUserRole PGUR ON PGUR.user_id = UL.user_id) ");
