@@ -51,13 +51,13 @@ namespace DebtorAccounts
 
 
                 // Dismissed means fired with an order date inside the period, bounds included.
-                if (workerRow.fired &&
+                if (workerRow.fired && !workerRow.Isorder_dateNull() &&
                     workerRow.order_date >= procedureStartDate &&
                     workerRow.order_date <= procedureFinishDate)
                 {
                     dismissedStaff.Add(worker);
                 }
-                else if (!workerRow.fired || (workerRow.fired &&
+                else if (!workerRow.fired || (workerRow.fired && !workerRow.Isorder_dateNull() &&
                       workerRow.order_date >= procedureStartDate))
                 {
                     // Working staff never show a dismissal order date, even if they were fired
