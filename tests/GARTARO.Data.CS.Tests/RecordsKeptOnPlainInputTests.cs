@@ -150,4 +150,45 @@ public class RecordsKeptOnPlainInputTests : IClassFixture<SchemaDatabase>
         Assert.Equal(1, _db.Scalar(role, group, admin));
         Assert.Equal(5, _db.Scalar(role, group, clerk));
     }
+
+    static Cell Text(string value) =>
+        new Cell { DataType = CellValues.InlineString, InlineString = new InlineString(new Text(value)) };
+
+    static void AddSheet(WorkbookPart workbook, Sheets sheets, uint id, params string[][] rows)
+    {
+        var part = workbook.AddNewPart<WorksheetPart>();
+        var data = new SheetData();
+        foreach (var row in rows)
+            data.Append(new Row(row.Select(Text)));
+        part.Worksheet = new Worksheet(data);
+        sheets.Append(new Sheet { Id = workbook.GetIdOfPart(part), SheetId = id, Name = "Лист" + id });
+    }
+
+    [Fact]
+    public void A_deposit_sheet_after_a_cover_sheet_is_read_column_by_column_page_by_page()
+    {
+        // An export tool's file: inline strings, no cell references, the list on the second sheet.
+        string path = Path.Combine(Path.GetTempPath(), "deposits-" + Guid.NewGuid().ToString("N") + ".xlsx");
+        using (var document = SpreadsheetDocument.Create(path, SpreadsheetDocumentType.Workbook))
+        {
+            var workbook = document.AddWorkbookPart();
+            workbook.Workbook = new Workbook();
+            var sheets = workbook.Workbook.AppendChild(new Sheets());
+            AddSheet(workbook, sheets, 1, new[] { "Выгрузка депозитов" }, new[] { "Арбитражный суд" });
+            AddSheet(workbook, sheets, 2,
+                new[] { "ФИО должника", "ИНН", "Номер дела" },
+                new[] { "Иванов Иван Иванович", "500100732259", "А40-12345/2023" },
+                new[] { "Петров Пётр Петрович", "500100732260", "А40-54321/2023" });
+        }
+        try
+        {
+            var reader = new ExcelFileValidator();
+            var first = reader.ReadDepositRows(path, 0, 1);
+            Assert.Equal(2, first.TotalCount);
+            var row = first.Data.Single();
+            Assert.Equal(("Иванов Иван Иванович", "500100732259", "А40-12345/2023"), (row.DebtorFIO, row.DebtorINN, row.CaseNumber));
+            Assert.Equal("Петров Пётр Петрович", reader.ReadDepositRows(path, 1, 1).Data.Single().DebtorFIO);
+        }
+        finally { File.Delete(path); }
+    }
 }

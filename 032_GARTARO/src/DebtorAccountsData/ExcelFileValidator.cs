@@ -171,6 +171,7 @@ namespace DebtorAccountsData
                     fileTemplate.HeaderRowIndex = templateParams.HeaderRowIndex;
                     fileTemplate.ColNameByColumnLetterId = templateParams.ColNameByColumnLetterId;
                     fileTemplate.SheetIndex = templateParams.SheetIndex;
+                    fileTemplate.WorkSheetIndex = templateParams.WorkSheetIndex;
 
                     fileTemplatesInfo.Add(strFilePath, fileTemplate);
                 }
@@ -244,6 +245,8 @@ namespace DebtorAccountsData
                         break;
                     }
 
+                    headerRowIndex = 1;
+
                     foreach (var row in sheetData.Elements<Row>())
                     {
                         if (targetSheetData != null)
@@ -270,6 +273,8 @@ namespace DebtorAccountsData
                                     colNameByColumnLetterId.Add(columnLetterId, cellValue);
                                 }
                             }
+
+                            colIndex++;
                         }
 
                         if (colNameByColumnLetterId.Any())
@@ -292,7 +297,7 @@ namespace DebtorAccountsData
                 ? new SheetLocation
                 {
                     SheetIndex = dataRowStartIndex,
-                    WorkSheetIndex = worksheetIndex,
+                    WorkSheetIndex = worksheetIndex - 1,
                     SheetData = targetSheetData,
                     HeaderRowIndex = headerRowIndex,
                     ColNameByColumnLetterId = colNameByColumnLetterId
@@ -557,11 +562,11 @@ namespace DebtorAccountsData
                     return cell.InnerText ?? String.Empty;
                 // Error
                 case CellValues.Error:
-                    // Error and inline-string cells yield an empty string.
+                    // Error cells yield an empty string.
                     break;
                 // InLine Strings
                 case CellValues.InlineString:
-                    break;
+                    return cell.InlineString != null ? (cell.InlineString.InnerText ?? string.Empty) : string.Empty;
                 // default
                 default:
                     break;
