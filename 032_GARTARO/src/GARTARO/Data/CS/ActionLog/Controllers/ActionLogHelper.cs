@@ -630,7 +630,7 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
                     {
                         oldClaimInfo = string.Format(" №{0} {1}", oldnfo.Isclaim_noNull() ? string.Empty : oldnfo.claim_no.ToString(), oldnfo._name);
                     }
-                    CreditorClaimRow newInfo = OBVEVO.Data.BO.CreditorClaimBO.GetById(itemRow.claim_id);
+                    CreditorClaimRow newInfo = claimId == Guid.Empty ? null : OBVEVO.Data.BO.CreditorClaimBO.GetById(claimId);
                     if (newInfo != null)
                     {
                         claimInfo = string.Format(" №{0} {1}", newInfo.Isclaim_noNull() ? string.Empty : newInfo.claim_no.ToString(), newInfo._name);
@@ -1540,14 +1540,14 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
                 string oldDisplayTextRow = string.Empty;
                 string displayTextRow = string.Empty;
 
-                ContactRow claimOld = ContactBO.GetById(oldNewspaperContactId).Contact[0];
+                ContactRow claimOld = ContactBO.GetById(oldNewspaperContactId).Contact.FirstOrDefault();
                 if (claimOld != null)
                 {
                     // The prefix is part of the compared text, so an old contact that is found but
                     // has no short name still differs from one that is not found.
                     oldDisplayTextRow = string.Format("наименование контрагента: {0}", claimOld.IsshortnameNull() ? string.Empty : claimOld.shortname);
                 }
-                ContactRow claim = ContactBO.GetById(newspaperContactId).Contact[0];
+                ContactRow claim = ContactBO.GetById(newspaperContactId).Contact.FirstOrDefault();
                 if (claim != null)
                 {
                     displayTextRow = string.Format("наименование контрагента: {0}", claim.IsshortnameNull() ? string.Empty : claim.shortname);
