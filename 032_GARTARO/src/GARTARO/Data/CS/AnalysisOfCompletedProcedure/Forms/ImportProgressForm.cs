@@ -50,6 +50,11 @@ namespace GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
             // be touched directly.
             btnClose.Text = "Закрыть";
 
+            if (e.Error != null)
+            {
+                ShowErrorMessage(e.Error.Message);
+            }
+
             if (closeRequested)
             {
                 Close();
