@@ -126,8 +126,8 @@ namespace GARTARO.Data.CS.AttachedFile
         }
 
         /// <summary>
-        /// Deletes files added since the last apply. Files marked Delete keep that mark; this
-        /// method does not unmark them.
+        /// Deletes files added since the last apply. Files marked Delete lose that mark and are
+        /// kept.
         /// </summary>
         public List<string> CancelChanges()
         {
@@ -145,6 +145,7 @@ namespace GARTARO.Data.CS.AttachedFile
                         undeletedFiles.Add(file.Name);
                     }
                 }
+                FileList.Where(s => s.Status == FileStatus.Delete).ToList().ForEach(s => s.Status = FileStatus.NotChange);
                 return undeletedFiles;
             }
             catch (Exception ex)
@@ -279,17 +280,14 @@ namespace GARTARO.Data.CS.AttachedFile
             {
                 if (ItemFolder.Exists)
                 {
-                    if (ItemFolder.GetFiles().Count() > 0)
+                    if (ItemFolder.GetFileSystemInfos().Length > 0)
                     {
                         if (!newDir.Exists)
                         {
                             newDir.Create();
                         }
 
-                        foreach (FileInfo file in ItemFolder.GetFiles())
-                        {
-                            file.CopyTo(Path.Combine(newDir.FullName, file.Name));
-                        }
+                        CopyDirectory(ItemFolder, newDir);
                     }
                     ItemFolder.Delete(true);
                 }
@@ -297,6 +295,24 @@ namespace GARTARO.Data.CS.AttachedFile
             catch (Exception ex)
             {
                 _l.ErrorFormat("Ошибка при попытке копирования файлов в новую папку:", ex);
+            }
+        }
+
+        private static void CopyDirectory(DirectoryInfo source, DirectoryInfo target)
+        {
+            if (!target.Exists)
+            {
+                target.Create();
+            }
+
+            foreach (FileInfo file in source.GetFiles())
+            {
+                file.CopyTo(Path.Combine(target.FullName, file.Name));
+            }
+
+            foreach (DirectoryInfo dir in source.GetDirectories())
+            {
+                CopyDirectory(dir, new DirectoryInfo(Path.Combine(target.FullName, dir.Name)));
             }
         }
     }
