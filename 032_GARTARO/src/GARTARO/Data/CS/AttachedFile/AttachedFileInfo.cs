@@ -104,7 +104,7 @@ namespace GARTARO.Data.CS.AttachedFile
                     {
                         if (IsImage)
                         {
-                            printDialog.Document = new PrintDocument();
+                            printDialog.Document = new PrintDocument { PrinterSettings = printDialog.PrinterSettings };
                             printDialog.Document.PrintPage += PrintImagePage;
                             printDialog.Document.Print();
                             // Print runs synchronously, so the handler can be detached right after
