@@ -67,11 +67,12 @@ namespace GARTARO.Data.CS.Auction
             // from the row.
             AuctionId = managerProcedureId;
             manproc = ManagerProcedureBO.GetByManProcId(managerProcedureId);
-            Json = _managerProcedureRow.json_biddings;
+            if (!_managerProcedureRow.Isjson_biddingsNull())
+                Json = _managerProcedureRow.json_biddings;
             var lst = _ser.DeserializeObject(Json);
             // An empty name leaves CurrentJson unset. A name that matches no element also leaves
             // it unset, and if several elements share the name, the last match wins.
-            if (nameAuction != "")
+            if (nameAuction != "" && lst != null)
             {
                 // Each element must be a JSON object carrying "Наименование"; a stored value that
                 // is not an array, or an element without that key, throws here.
@@ -115,7 +116,8 @@ namespace GARTARO.Data.CS.Auction
         public AuctionAdapter()
         {
             manproc = new ManagerProcedureDS();
-            PreperJson(manproc.ManagerProcedure[0].json_biddings);
+            if (manproc.ManagerProcedure.Count > 0)
+                PreperJson(manproc.ManagerProcedure[0].json_biddings);
         }
         /// <summary>
         /// Замена лота в списке биддингов с сохранением в базе данных
@@ -605,15 +607,13 @@ namespace GARTARO.Data.CS.Auction
         {
             var request = (HttpWebRequest)WebRequest.Create(url);
             request.Method = "POST";
-            // ContentLength counts characters. This equals the byte count only because the body is
-            // ASCII-encoded below: any non-ASCII character becomes '?' and keeps the length the
-            // same.
-            request.ContentLength = json.Length;
+            // ContentLength is the byte count of the UTF-8 encoded body written below.
+            request.ContentLength = Encoding.UTF8.GetByteCount(json);
             request.ContentType = "application/x-www-form-urlencoded";
 
             using (var stream = request.GetRequestStream())
             {
-                var bytes = new ASCIIEncoding().GetBytes(json);
+                var bytes = Encoding.UTF8.GetBytes(json);
                 stream.Write(bytes, 0, bytes.Length);
                 stream.Flush();
                 stream.Close();
