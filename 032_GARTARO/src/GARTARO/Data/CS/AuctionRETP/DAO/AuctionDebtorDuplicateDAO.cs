@@ -28,8 +28,8 @@ namespace GARTARO.Data.CS.AuctionRETP.DAO
 
         public IEnumerable<DebtorDuplicateInfo> GetGetDebtorsDuplicatesByManager(string inn, Guid managerId)
         {
-            // Keyed by debtor id because the join yields one row per procedure of a debtor; only
-            // the first row seen for each debtor is kept.
+            // Keyed by debtor id because the join yields one row per procedure of a debtor; the
+            // first row seen for each debtor is kept unless a later row grants editing.
             var resarr = new Dictionary<Guid, DebtorDuplicateInfo>();
 
             using (IDbCommand cmd = this.GetDebtorsDuplicatesByInnCommand(inn))
@@ -41,11 +41,15 @@ namespace GARTARO.Data.CS.AuctionRETP.DAO
                         DebtorDuplicateInfo ent = new DebtorDuplicateInfo();
                         this.ReadDebtorDuplicateInfoFromDataReaderByManager(ent, managerId, r);
 
-                        // Later rows for the same debtor are dropped, so its flags and manager
-                        // name come from whichever row the reader returns first.
+                        // A later row for the same debtor replaces the kept one only when it
+                        // grants editing to this manager.
                         if (!resarr.ContainsKey(ent.DebtorId))
                         {
                             resarr.Add(ent.DebtorId, ent);
+                        }
+                        else if (ent.DebtorPropsEditable && !resarr[ent.DebtorId].DebtorPropsEditable)
+                        {
+                            resarr[ent.DebtorId] = ent;
                         }
                     }
                 }
