@@ -323,7 +323,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
                                     // the "other accounts for settlements" account and the
                                     // creditor name contains the manager's name.
                                     bool isCompareAccountsPayment = claimRow.Creditor.Contains(managerNameRtrim);
-                                    if (thisAccTrans.account_id.Equals(accForOtherDistributionAccount.account_id) && isCompareAccountsPayment)  // Если платеж из счета "Другие счета для расчетов"
+                                    if (accForOtherDistributionAccount != null && thisAccTrans.account_id.Equals(accForOtherDistributionAccount.account_id) && isCompareAccountsPayment)  // Если платеж из счета "Другие счета для расчетов"
                                     {
                                         //Перенос дс
                                         newAccountTransaction.merge_id = Guid.NewGuid();
@@ -361,10 +361,10 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
                                         newAccountTransactionRecord.account_id = accountDepositAccountRow.account_id;
 
                                         // This overwrites the negative remainder set earlier with
-                                        // the full claim amount, taken as a positive value.
+                                        // the same remainder, taken as a positive value.
                                         DBCommon.SetDbValue(newAccountTransaction,
                                             "amount",
-                                            claimRow.Amount.ToString(),
+                                            sumPaid.ToString(),
                                             DBCommon.DBTypeEnum.Decimal);
 
                                         if (accForOtherDistributionAccount != null)
