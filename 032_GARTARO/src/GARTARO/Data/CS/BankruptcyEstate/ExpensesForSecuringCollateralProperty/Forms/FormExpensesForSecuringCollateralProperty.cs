@@ -242,8 +242,9 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
 
             // Only the open-claim handler is detached; the handler attached by PayOfClaims stays
             // on the worker, which is dropped anyway.
-            this.bg.DoWork -= this.formBackgrondWork;
-            this.bg.RunWorkerCompleted -= this.formbackgroundCompleted;
+            var worker = (BackgroundWorker) eColumn;
+            worker.DoWork -= this.formBackgrondWork;
+            worker.RunWorkerCompleted -= this.formbackgroundCompleted;
             this.bg = null;
         }
 
