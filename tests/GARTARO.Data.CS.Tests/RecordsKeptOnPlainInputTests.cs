@@ -191,4 +191,34 @@ public class RecordsKeptOnPlainInputTests : IClassFixture<SchemaDatabase>
         }
         finally { File.Delete(path); }
     }
+
+    [Fact]
+    public void A_claims_pledge_links_survive_a_save_without_changes_and_come_back_when_chosen_again()
+    {
+        Guid claim = Guid.NewGuid(), item = Guid.NewGuid();
+        using (var conn = _db.Open())
+        {
+            DB.g_Connection = conn;
+            try
+            {
+                SelectionCollateralPropertyController.SaveDataInDB(claim, true, new[] { new SelectionInfo { ItemId = item, IsSelected = true } });
+
+                // The claim form loads the selection, and the claim is saved again unchanged.
+                var loaded = new[] { new SelectionInfo { ItemId = item } };
+                SelectionCollateralPropertyController.CheckAndSetSelectionInDBByClaimId(loaded, claim);
+                SelectionCollateralPropertyController.SaveDataInDB(claim, true, loaded);
+                Assert.Equal(1L, _db.Scalar("SELECT count(*) FROM ItemListCreditorClaim WHERE claim_id = @p0", claim));
+
+                // Saved once as not secured, then secured again with the same item chosen.
+                SelectionCollateralPropertyController.SaveDataInDB(claim, false, loaded);
+                loaded[0].IsSelected = true;
+                SelectionCollateralPropertyController.SaveDataInDB(claim, true, loaded);
+                Assert.Equal(1L, _db.Scalar("SELECT count(*) FROM ItemListCreditorClaim WHERE claim_id = @p0", claim));
+            }
+            finally
+            {
+                DB.g_Connection = null;
+            }
+        }
+    }
 }

@@ -76,6 +76,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.SelectionCollateralProperty
                     {
                         var item = items.ItemListCreditorClaim.FirstOrDefault(g => g.item_id == selectionInfo.ItemId);
                         selectionInfo.InDB = item != null;
+                        selectionInfo.IsSelected = item != null;
                     }
                 }
             }
@@ -178,14 +179,14 @@ namespace GARTARO.Data.CS.BankruptcyEstate.SelectionCollateralProperty
             {
                 if (selectionList.Any(g => g.InDB))
                 {
-                    // InDB flags are not reset here, so a later call still sees them as true and
-                    // will run the delete again.
+                    // InDB flags are reset below, so a later call sees nothing left to delete.
                     ItemListCreditorClaimBO.DeleteAllByClaimId(claimId, tr);
                 }
 
                 foreach (var selection in selectionList)
                 {
                     selection.IsSelected = false;
+                    selection.InDB = false;
                 }
             }
         }
