@@ -221,4 +221,41 @@ public class RecordsKeptOnPlainInputTests : IClassFixture<SchemaDatabase>
             }
         }
     }
+
+    [Fact]
+    public void A_building_claim_without_a_building_is_extracted_beside_one_with_its_building()
+    {
+        Guid manproc = Guid.NewGuid(), deptor = Guid.NewGuid(), manager = Guid.NewGuid(), creditor = Guid.NewGuid(),
+            building = Guid.NewGuid(), registry = Guid.NewGuid();
+        _db.Insert("Deptor", ("deptor_id", deptor), ("name", "ООО Застройщик"));
+        _db.Insert("Manager", ("manager_id", manager), ("lastname", "Иванов"), ("firstname", "Иван"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manproc), ("deptor_id", deptor), ("manager_id", manager),
+            ("procedure_id", DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)));
+        _db.Insert("Contact", ("contact_id", creditor), ("lastname", "ООО Дольщик"), ("type_id", new Guid("00000003-0000-0000-0000-000000000000")),
+            ("post_index", "170000"), ("country", "Россия"), ("region1", "Тверская обл."), ("city", "Тверь"), ("a_address", "ул. Садовая, 1"),
+            ("post_index2", ""), ("country2", ""), ("region2", ""), ("city2", ""), ("a_address2", ""));
+        _db.Insert("Building", ("building_id", building), ("manproc_id", manproc), ("name", "Дом 1"), ("post_index", "170001"),
+            ("province", "Тверская обл."), ("city", "Тверь"), ("address", "ул. Новая, 5"));
+        _db.Insert("CreditorRegistry", ("registry_id", registry), ("contact_id", creditor), ("name", ""), ("manproc_id", manproc),
+            ("queue", (short)100), ("part", (short)0), ("creditor_no", 1), ("date_in", new DateTime(2024, 1, 10)));
+        foreach (var (claim, place) in new[] { (Guid.NewGuid(), (Guid?)building), (Guid.NewGuid(), null) })
+            _db.Insert("CreditorClaim", ("claim_id", claim), ("root_id", claim), ("registry_id", registry), ("building_id", place),
+                ("building_premise_info", "{\"premiseType\": 4}"), ("building_sum", 900000m), ("building_rest", 900000m), ("claim", "Договор № 3"),
+                ("date_in", new DateTime(2024, 2, 1)), ("include", true));
+        using (var conn = _db.Open())
+        {
+            DB.g_Connection = conn;
+            try
+            {
+                var claims = new GARTARO.Data.CS.BuildingDeveloper.Document.ExtractFundController(creditor, manproc, false).GetItemsDataForDocument().Single().BuildingClaims;
+
+                Assert.Equal(2, claims.Count);
+                Assert.Single(claims, c => c.PremiseData.BuildingAddress != null && c.PremiseData.BuildingAddress.Contains("ул. Новая, 5"));
+            }
+            finally
+            {
+                DB.g_Connection = null;
+            }
+        }
+    }
 }

@@ -220,7 +220,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.Document
         {
             // The building may be missing from buildingDS (e.g. null building id or not found), in
             // which case null is passed on.
-            return claimRow.ToExtractFundBuildingClaim(buildingDS.Building.FirstOrDefault(b => b.building_id == claimRow.building_id));
+            return claimRow.ToExtractFundBuildingClaim(claimRow.Isbuilding_idNull() ? null : buildingDS.Building.FirstOrDefault(b => b.building_id == claimRow.building_id));
         }
     }
 }
