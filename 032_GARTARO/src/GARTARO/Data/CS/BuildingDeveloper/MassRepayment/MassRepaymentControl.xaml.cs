@@ -61,18 +61,23 @@ namespace GARTARO.Data.CS.BuildingDeveloper.MassRepayment
                     var mask = DATE_MASK.ToArray();
                     int i = 0;
                     int j = 0;
-                    while (i < chars.Count())
+                    int skip = DATE_MASK.Length - chars.Count();
+                    while (i < chars.Count() && j < mask.Length)
                     {
-                        // The slot at the caret is skipped, so the deleted position becomes an
-                        // underscore again. Example: deleting the 5 from "15.03.2024" with caret
-                        // at 1 gives "1_.03.2024".
+                        // The slots from the caret on, as many as were deleted, are skipped, so the
+                        // deleted positions become underscores again. Example: deleting the 5 from
+                        // "15.03.2024" with caret at 1 gives "1_.03.2024".
                         if (j == idx)
-                        { j++; }
+                        { j += skip; }
+                        if (j >= mask.Length)
+                        { break; }
                         if (mask[j] == '.' && chars[i] != '.')
                         { j++; }
+                        if (j >= mask.Length)
+                        { break; }
                         if (mask[j] != '.' && chars[i] == '.')
                         { i++; }
-                        if (Char.IsDigit(chars[i]))
+                        if (i < chars.Count() && Char.IsDigit(chars[i]))
                         {
                             mask[j] = chars[i];
                         }
