@@ -882,7 +882,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 try
                 {
                     List<AssemblyGroupClaim> list = new List<AssemblyGroupClaim>();
-                    foreach (var cMember in _dataMeeting.ClaimGroup)
+                    foreach (var cMember in _dataMeeting.ClaimGroup ?? Enumerable.Empty<ClaimGroup>())
                     {
                         if (cMember.IsRegistred)
                         {
@@ -1289,9 +1289,9 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 row.PresentVoteUnsecuredPercent = AssemblyPresentParticipantUnsecuredClaimSum > 0 ? row.ClaimSum / AssemblyPresentParticipantUnsecuredClaimSum : 0;
 
                 row.Address = member.Address?.AddressString ?? string.Empty;
-                var series = member.Passport.Serial;
-                var number = member.Passport.Number;
-                var issued = member.Passport.GivenBy;
+                var series = member.Passport?.Serial;
+                var number = member.Passport?.Number;
+                var issued = member.Passport?.GivenBy;
                 if (!string.IsNullOrEmpty(series) && !string.IsNullOrEmpty(number) && !string.IsNullOrEmpty(issued))
                 {
                     row.PassportData = string.Format("{0}, {1}, {2}", series, number, issued);
