@@ -536,9 +536,9 @@ namespace GARTARO.Data.CS.CreditorMeeting
             }
 
             List<AssemblyGroupClaim> assemblyClaimGroups = assembly.AssemblyGroupClaimList;
-            // The indexes are passed by value, so numbering inside the groups does not carry back
-            // here. Participants that cannot vote continue from this method's own counter.
-            AddClaimGroupIntoXml(ref output, xmldom, assembly, assemblyClaimGroups, assemblyParticiapts, includeIndex, notIncludeIndex, hasQuestionForPledgers, ref claimSum, ref claimPercent, ref claimPresentPercent);
+            // The indexes are passed by reference, so numbering inside the groups carries back
+            // here. Participants that cannot vote continue after the group rows.
+            AddClaimGroupIntoXml(ref output, xmldom, assembly, assemblyClaimGroups, assemblyParticiapts, ref includeIndex, ref notIncludeIndex, hasQuestionForPledgers, ref claimSum, ref claimPercent, ref claimPresentPercent);
             
             foreach (AssemblyParticipant aParticipant in assemblyParticiapts.Where(_ => !_.CanVote).ToList())
             {
@@ -571,7 +571,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
         /// <param name="суммаГолосующихПрисутствующих"></param>
         /// <param name="суммаГолосовОтРеестраГолосующих"></param>
         /// <param name="суммаГолосовПрисутствующих"></param>
-        public void AddClaimGroupIntoXml(ref StringBuilder output, XmlDocument xmldom, AssemblyAdapter assemblyAdapter, List<AssemblyGroupClaim> assemblyClaimGroups, List<AssemblyParticipant> assemblyParticiapts, int includeIndex, int notIncludeIndex, bool естьВопросыДляЗалоговыхКредиторов,
+        public void AddClaimGroupIntoXml(ref StringBuilder output, XmlDocument xmldom, AssemblyAdapter assemblyAdapter, List<AssemblyGroupClaim> assemblyClaimGroups, List<AssemblyParticipant> assemblyParticiapts, ref int includeIndex, ref int notIncludeIndex, bool естьВопросыДляЗалоговыхКредиторов,
                                           ref decimal суммаГолосующихПрисутствующих, ref decimal суммаГолосовОтРеестраГолосующих, ref decimal суммаГолосовПрисутствующих)
         {
             foreach (AssemblyGroupClaim group in assemblyClaimGroups)
@@ -1488,9 +1488,9 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     }
                     if (item.ЗначениеОтвета == "no")
                     {
-                        // Unlike the "yes" branch, this row is not wrapped in a "<tr>" tag. The
+                        // Like the "yes" branch, this row is wrapped in a "<tr>" tag. The
                         // closing "</tr>" comes from the percent cell below.
-                        output.Append(string.Format("<td align='right' valign='top' width='10%'>«ПРОТИВ»</td><td align='right' valign='top' width='5%'>&#151;</td><td align='center' valign='top' width='20%'>{0}",
+                        output.Append(string.Format("<tr><td align='right' valign='top' width='10%'>«ПРОТИВ»</td><td align='right' valign='top' width='5%'>&#151;</td><td align='center' valign='top' width='20%'>{0}",
                             item.КоличествоГолосов));
                         if (item.КоличествоГолосов == "1")
                         {
@@ -1512,7 +1512,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     }
                     if (item.ЗначениеОтвета == "absent")
                     {
-                        output.Append(string.Format("<td align='right' valign='top' width='10%'>«ВОЗДЕРЖАЛИСЬ»</td><td align='right' valign='top' width='5%'>&#151;</td><td align='center' valign='top' width='20%'>{0}",
+                        output.Append(string.Format("<tr><td align='right' valign='top' width='10%'>«ВОЗДЕРЖАЛИСЬ»</td><td align='right' valign='top' width='5%'>&#151;</td><td align='center' valign='top' width='20%'>{0}",
                             item.КоличествоГолосов));
                         if (item.КоличествоГолосов == "1")
                         {
@@ -1605,8 +1605,8 @@ namespace GARTARO.Data.CS.CreditorMeeting
                         output.Append(" голосов ");
                     }
 
-                    // The cell opened in the format above is not closed before "</tr>".
-                    output.Append(string.Format("(<b>{0} %</b> {1})",
+                    // The cell opened in the format above is closed before "</tr>".
+                    output.Append(string.Format("(<b>{0} %</b> {1})</td>",
                                 Util.FormatCurrency(Decimal.Parse(item.КоличествоГолосов, CultureInfo.InvariantCulture) / typeOfCalc * 100),
                                 typeOfCalcStr));
                     output.Append("</tr>");
@@ -2505,9 +2505,8 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 outItem.Number = string.IsNullOrEmpty(item.номерВсписке) ? issueCounter.ToString() : item.номерВсписке;
                 outItem.IdBulletinUser = Guid.Empty;
                 outItem.BulletinType = item.типБюллетеня;
-                // IsPresentCalcPercent is filled from the secured-votes flag, not from the
-                // calculation type.
-                outItem.IsPresentCalcPercent = item.учетГолосовЗалогКредиторов;
+                // IsPresentCalcPercent is filled from the calculation type.
+                outItem.IsPresentCalcPercent = item.типРасчетаГолосов == "От числа присутствующих на собрании";
 
                 // Both branches add the item, so isOnlyInAgenda has no effect on the result.
                 if (isOnlyInAgenda && item.включенВповестку)
@@ -2621,11 +2620,9 @@ namespace GARTARO.Data.CS.CreditorMeeting
             }
 
             output.AppendFormat("<{0}>", name);
-            // The value is passed to AppendFormat as a format string, so a literal brace in it is
-            // treated as a placeholder and can throw. GenerateValidXmlString replaces braces with
-            // character references for this reason. Values that do not go through it, such as
-            // status or registration time, must not contain braces.
-            output.AppendFormat(text);
+            // The value is appended as plain text, so a literal brace in it is kept as is.
+            // GenerateValidXmlString also replaces braces with character references.
+            output.Append(text);
             output.AppendFormat("</{0}>\r\n", name);
         }
 
