@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Globalization;
 using System.Linq;
 using System.Text;
 using System.Web.Script.Serialization;
@@ -190,14 +191,14 @@ namespace OBVEVO.DBUpdate.ItemList
                 // When both keys are present, total_cost wins because it is read second and
                 // overwrites the value from total_cost_FU.
                 if (movable.ContainsKey("total_cost_FU") && movable["total_cost_FU"] != null && movable["total_cost_FU"].ToString() != string.Empty)
-                    price_balance = Convert.ToDouble(movable["total_cost_FU"].ToString().Replace(".", ","));
+                    price_balance = Convert.ToDouble(movable["total_cost_FU"].ToString().Replace(",", "."), CultureInfo.InvariantCulture);
 
                 if (movable.ContainsKey("total_cost") && movable["total_cost"] != null && movable["total_cost"].ToString() != string.Empty)
-                    price_balance = Convert.ToDouble(movable["total_cost"].ToString().Replace(".", ","));
+                    price_balance = Convert.ToDouble(movable["total_cost"].ToString().Replace(",", "."), CultureInfo.InvariantCulture);
 
                 double price_manager = 0;
                 if (movable.ContainsKey("total_cost_appraiser") && movable["total_cost_appraiser"] != null && movable["total_cost_appraiser"].ToString() != string.Empty)
-                    price_manager = Convert.ToDouble(movable["total_cost_appraiser"].ToString().Replace(".", ","));
+                    price_manager = Convert.ToDouble(movable["total_cost_appraiser"].ToString().Replace(",", "."), CultureInfo.InvariantCulture);
 
                 string report_string = string.Empty;
                 if (movable.ContainsKey("report_string") && movable["report_string"] != null && movable["report_string"].ToString() != string.Empty)
@@ -246,7 +247,7 @@ namespace OBVEVO.DBUpdate.ItemList
                 double objectSaleValue = 0;
                 if (movable.ContainsKey("object_sale_value") && movable["object_sale_value"] != null && movable["object_sale_value"].ToString() != string.Empty)
                 {
-                    objectSaleValue = Convert.ToDouble(movable["object_sale_value"].ToString().Replace(".", ","));
+                    objectSaleValue = Convert.ToDouble(movable["object_sale_value"].ToString().Replace(",", "."), CultureInfo.InvariantCulture);
                 }
 
                 // A non-boolean value for this key is ignored, and the item is then treated as
@@ -313,7 +314,7 @@ namespace OBVEVO.DBUpdate.ItemList
                 double price_balance = 0, price_estimation = 0, price_permane = 0;
 
                 if (movable.ContainsKey("balance") && movable["balance"] != null && movable["balance"].ToString() != string.Empty)
-                    price_balance = Convert.ToDouble(movable["balance"].ToString().Replace(".", ","));
+                    price_balance = Convert.ToDouble(movable["balance"].ToString().Replace(",", "."), CultureInfo.InvariantCulture);
 
                 string report_string = string.Empty;
                 if (movable.ContainsKey("report_string") && movable["report_string"] != null && movable["report_string"].ToString() != string.Empty)
@@ -487,7 +488,7 @@ namespace OBVEVO.DBUpdate.ItemList
 
                 double objectSaleValue = 0;
                 if (item.ContainsKey("object_sale_value") && item["object_sale_value"] != null && item["object_sale_value"].ToString() != string.Empty)
-                    objectSaleValue = Convert.ToDouble(item["object_sale_value"].ToString().Replace(".", ","));
+                    objectSaleValue = Convert.ToDouble(item["object_sale_value"].ToString().Replace(",", "."), CultureInfo.InvariantCulture);
 
                 DateTime objectSaleDate = new DateTime();
                 object val = null;
