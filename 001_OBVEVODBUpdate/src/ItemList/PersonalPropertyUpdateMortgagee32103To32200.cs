@@ -195,11 +195,9 @@ namespace OBVEVO.DBUpdate.ItemList
                                     data.Address = JsonConvert.DeserializeObject<AddressData>(addressStr);
                                 }
                             }
-                            else
+                            else if (oldData.Address != null)
                             {
-                                // This mapping dereferences oldData.Address without a null check,
-                                // so an old entry with no address throws here and the record is
-                                // only logged.
+                                // Without an old address the holder keeps its empty default.
                                 data.Address = new AddressData
                                 {
                                     Region = oldData.Address.Region != null ? oldData.Address.Region.Text : string.Empty,
