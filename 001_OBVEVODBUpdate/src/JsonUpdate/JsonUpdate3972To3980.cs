@@ -31,7 +31,10 @@ namespace OBVEVO.DBUpdate.JsonUpdate
             using (var command = connection.CreateCommand())
             {
                 command.CommandText = "SELECT json FROM Assembly";
-                using (var reader = command.ExecuteReader())
+                var rows = new DataTable();
+                using (var read = command.ExecuteReader())
+                    rows.Load(read);
+                using (var reader = rows.CreateDataReader())
                 {
                     if (reader != null)
                     {
@@ -188,7 +191,10 @@ namespace OBVEVO.DBUpdate.JsonUpdate
                 // Matches either contact 25, converted to a Guid, or the court by its name. Both
                 // may return the same row, and updating it twice gives the same result.
                 command.AddWithValue("@contact_id", Util.ConvertLongToGuid(25L));
-                using (var reader = command.ExecuteReader())
+                var rows = new DataTable();
+                using (var read = command.ExecuteReader())
+                    rows.Load(read);
+                using (var reader = rows.CreateDataReader())
                 {
                     if (reader != null)
                     {
