@@ -38,7 +38,10 @@ namespace OBVEVO.DBUpdate.JsonUpdate
             using (var command = connection.CreateCommand())
             {
                 command.CommandText = "SELECT * FROM PersonalItem";
-                using (var reader = command.ExecuteReader())
+                var rows = new DataTable();
+                using (var read = command.ExecuteReader())
+                    rows.Load(read);
+                using (var reader = rows.CreateDataReader())
                 {
                     try
                     {
