@@ -43,7 +43,10 @@ namespace OBVEVO.DBUpdate.JsonUpdate
             {
                 selectCommand.CommandText = @"SELECT * FROM PersonalItem";               
 
-                using (IDataReader rdr = selectCommand.ExecuteReader())
+                var rows = new DataTable();
+                using (var read = selectCommand.ExecuteReader())
+                    rows.Load(read);
+                using (IDataReader rdr = rows.CreateDataReader())
                 {
                     while (rdr.Read())
                     {
@@ -56,9 +59,8 @@ namespace OBVEVO.DBUpdate.JsonUpdate
                         new_json["Data"] = ConvertJson((IDictionary<string, object>) new_json["Data"],
                             (IDictionary<string, object>) _JsonSerializer.DeserializeObject(rdr["json"].ToString()),
                             connection);
-                        // The UPDATE is issued while the reader over PersonalItem is still open,
-                        // so this needs a provider that allows a second command on the same
-                        // connection during a read.
+                        // The rows were read in full before, so the UPDATE runs with no reader
+                        // open on the connection.
                         Update(new Guid(rdr["item_id"].ToString()), _JsonSerializer.Serialize(new_json), connection);
                     }
                 }
