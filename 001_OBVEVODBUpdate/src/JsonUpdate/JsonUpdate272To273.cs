@@ -326,7 +326,10 @@ namespace OBVEVO.DBUpdate.JsonUpdate
                 using (var cmd = connection.CreateCommand()) {
                     cmd.CommandText = "SELECT corresp_address_json, sro_address_json, manager_id FROM Manager";
 
-                    using (var rdrAssembly = cmd.ExecuteReader()) {
+                    var rows = new DataTable();
+                    using (var read = cmd.ExecuteReader())
+                        rows.Load(read);
+                    using (var rdrAssembly = rows.CreateDataReader()) {
 
                         // All manager rows are updated inside one transaction that commits only
                         // after the whole loop. An exception on any row means nothing from this
@@ -356,8 +359,8 @@ namespace OBVEVO.DBUpdate.JsonUpdate
                                 ConvertAddress (sro_json);
                             }
                             
-                            // The row is written while the reader is still open, using the
-                            // transaction begun above.
+                            // The row is written in the transaction begun above, the rows
+                            // having been read in full first.
                             Update(transaction, connection, new Guid(rdrAssembly["manager_id"].ToString()), corresp_json, sro_json);
                         }
 
