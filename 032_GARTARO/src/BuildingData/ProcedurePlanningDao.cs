@@ -557,11 +557,10 @@ namespace BuildingData
 
             if (isWorkDays)
             {
-                // In work-day mode the calendar counts from the original date, not from the
-                // month-shifted result, and that result is returned unchanged. Before the base
+                // In work-day mode the calendar counts from the month-shifted date. Before the base
                 // date it receives a negative count, after it a positive one.
-                if (direction < 0) { result = calendar.GetFirstWorkDateForPeriod(date, skipDays * direction); }
-                else { result = calendar.GetLastWorkDateForPeriod(date, skipDays); }
+                if (direction < 0) { result = calendar.GetFirstWorkDateForPeriod(result, skipDays * direction); }
+                else { result = calendar.GetLastWorkDateForPeriod(result, skipDays); }
 
                 return result;
             }
