@@ -324,8 +324,8 @@ namespace App.Http
     }
 
     /// <summary>
-    /// Allocates the buffer from the Content-Length header, so a response without that header makes
-    /// int.Parse throw. If the stream ends early, the rest of the buffer stays zero-filled.
+    /// Allocates the buffer from the Content-Length header; a response without that header is read
+    /// to its end. If the stream ends early, the rest of the buffer stays zero-filled.
     /// </summary>
     protected byte[] ReadBytes(string url, HttpWebRequest httpRequest)
     {
@@ -341,6 +341,12 @@ namespace App.Http
               string response1 = HttpClientBase.ReadLines(sr);
               throw this.LogException((Exception) new HttpClientBase.UnsuccessfulStatusException(url, statusCode, response1));
             }
+          }
+          else if (string.IsNullOrEmpty(response.Headers[HttpResponseHeader.ContentLength]))
+          {
+            MemoryStream memory = new MemoryStream();
+            responseStream.CopyTo(memory);
+            return memory.ToArray();
           }
           else
           {
