@@ -485,6 +485,12 @@ namespace gartaro.datamart
             }
           }
 
+          if (string.IsNullOrEmpty(webResponse.Headers[HttpResponseHeader.ContentLength]))
+          {
+            MemoryStream M = new MemoryStream();
+            R.CopyTo(M);
+            return M.ToArray();
+          }
           {
             int hsz = int.Parse(webResponse.Headers[HttpResponseHeader.ContentLength]);
             {
