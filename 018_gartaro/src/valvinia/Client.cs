@@ -514,11 +514,16 @@ namespace gartaro.valvinia
                     }
                 }
                 // \\ обработка ошибок, не порождающих эксепшн.
+                else if (string.IsNullOrEmpty(response.Headers[HttpResponseHeader.ContentLength]))
+                {
+                    MemoryStream memory = new MemoryStream();
+                    responseStream.CopyTo(memory);
+                    return memory.ToArray();
+                }
                 else
                 {
-                    // This needs a Content-Length header, because int.Parse throws on a missing
-                    // value. If the stream ends early, the loop stops and the rest of the array
-                    // stays zero.
+                    // The array is sized from the Content-Length header. If the stream ends early,
+                    // the loop stops and the rest of the array stays zero.
                     int len = int.Parse(response.Headers[HttpResponseHeader.ContentLength]);
                     byte[] bytes = new byte[len];
                     int offset = 0;
