@@ -475,8 +475,14 @@ namespace App.Bridge
                         throw LogException(new UnsuccessfulResponseException(url, statusCode, body));
                     }
                 }
-                // Throws if the response has no Content-Length header, as with chunked responses.
-                // The buffer is sized from that header.
+                // A response without a Content-Length header, as with chunked responses, is read
+                // to its end; otherwise the buffer is sized from that header.
+                if (string.IsNullOrEmpty(response.Headers[HttpResponseHeader.ContentLength]))
+                {
+                    MemoryStream memory = new MemoryStream();
+                    stream.CopyTo(memory);
+                    return memory.ToArray();
+                }
                 int length = int.Parse(response.Headers[HttpResponseHeader.ContentLength]);
                 Byte[] data = new Byte[length];
                 int offset = 0;
