@@ -518,6 +518,12 @@ namespace gartaro.datamart
 							throw new Exception( StringTable.GetString23647(), http_status_code, body );
 						}
 					}
+					if ( string.IsNullOrEmpty( response.Headers[HttpResponseHeader.ContentLength] ) )
+					{
+						MemoryStream memory = new MemoryStream();
+						stream.CopyTo( memory );
+						return memory.ToArray();
+					}
 					int length = int.Parse( response.Headers[HttpResponseHeader.ContentLength] );
 					byte[] content = new byte[length];
 					int offset = 0;
