@@ -443,7 +443,13 @@ namespace gartaro.valvinia
                         }
                     }
 
-                    // Requires a Content-Length header; if it is missing, int.Parse throws.
+                    // Without a Content-Length header the response is read to its end.
+                    if (string.IsNullOrEmpty(webResponse.Headers[HttpResponseHeader.ContentLength]))
+                    {
+                        MemoryStream memory = new MemoryStream();
+                        stream.CopyTo(memory);
+                        return memory.ToArray();
+                    }
                     int length = int.Parse(webResponse.Headers[HttpResponseHeader.ContentLength]);
 
                     byte[] byteBuffer = new byte[length];
