@@ -111,8 +111,9 @@ namespace valvinia.db
         {
             if (null == m_connection)
             {
-                m_connection = CreateConnection();
-                m_connection.Open();
+                var con = CreateConnection();
+                con.Open();
+                m_connection = con;
             }
             return m_connection;
         }
