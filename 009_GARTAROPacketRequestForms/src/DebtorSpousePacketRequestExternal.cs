@@ -226,21 +226,26 @@ namespace GARTARO.PacketRequest.Forms
 
         /// <summary>
         /// Runs synchronously on the caller's thread; the form stays disabled until the controller
-        /// returns, and an exception leaves it disabled.
+        /// returns or throws.
         /// </summary>
         public string GetKO(string personData)
         {
             DisableForm();
-            SendGenerationLog($"Запрашиваем информацию о контролирующих органах...");
-            string result = _controller.GetKO(personData);
-            // Failure is detected only by the result text containing "Ошибка"; a null result
-            // throws here.
-            if (result.Contains("Ошибка"))
-                SendGenerationLog($"Что-то пошло не так... Попробуйте ещё раз");
-            else
-                SendGenerationLog($"Успешно!");
-            EnableForm();
-            return result;
+            try
+            {
+                SendGenerationLog($"Запрашиваем информацию о контролирующих органах...");
+                string result = _controller.GetKO(personData);
+                // Failure is detected by a missing result or by the result text containing "Ошибка".
+                if (result == null || result.Contains("Ошибка"))
+                    SendGenerationLog($"Что-то пошло не так... Попробуйте ещё раз");
+                else
+                    SendGenerationLog($"Успешно!");
+                return result;
+            }
+            finally
+            {
+                EnableForm();
+            }
         }
 
         private void SendGenerationLog(string message)
