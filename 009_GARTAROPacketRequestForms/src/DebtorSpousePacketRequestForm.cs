@@ -79,10 +79,12 @@ namespace GARTARO.PacketRequest.Forms
 
         public void InvokeScript(string script, params object[] args)
         {
-            // Calls made on the UI thread are dropped, because only the InvokeRequired branch does
-            // anything; this suits callbacks that come from background tasks.
+            // Calls from background tasks are passed to the UI thread; calls made on the UI thread
+            // reach the page directly.
             if (!IsDisposed && InvokeRequired)
                 BeginInvoke(new InvokeScriptDelegate(InvokeScriptLocal), new object[] { script, args });
+            else if (!IsDisposed)
+                InvokeScriptLocal(script, args);
         }
 
         private delegate void InvokeScriptDelegate(string script, params object[] args);
