@@ -16,9 +16,7 @@ namespace GALRIRIX.KmImport
         {
             get
             {
-                // Reports WorkInProcess, not the NDS member of typeKM, so VAT items show up under
-                // that category.
-                return typeKM.WorkInProcess;
+                return typeKM.NDS;
             }
 
         } // TypeKM
