@@ -14,7 +14,7 @@ namespace GALRIRIX.Interop.Application1C.Import.Km.NDS
 		/// <summary>
 		/// тип КМ
 		/// </summary>
-		public override typeKM	TypeKM { get { return typeKM.WorkInProcess; } }
+		public override typeKM	TypeKM { get { return typeKM.NDS; } }
 		/// <summary>
 		/// количество равно нулю
 		/// </summary>
