@@ -138,6 +138,7 @@ namespace GALRIRIX.KmImport
             {
                 // Replaced by the closing debit balance of account 01 when it exists.
                 osimp.PriceBalance = _itogi.FDB(); 
+                osimp.EndCost = osimp.PriceBalance;
 
 
                 if (_itogi.GetAccount(__subcontoGroupPrior, "02"))
