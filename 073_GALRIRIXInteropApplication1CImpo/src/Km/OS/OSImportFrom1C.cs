@@ -107,14 +107,15 @@ namespace GALRIRIX.Interop.Application1C.Import.Km.OS
                             if (_itogi.GetAccount(1, "01"))
                             {
                                 Kmitem.PriceBalance = _itogi.FDB(); // сумма начисления
+                                Kmitem.EndCost = Kmitem.PriceBalance;
                                 if (_itogi.GetAccount(1, "02"))
                                 {
                                     // бухгалтерский счет 02   -- амортизация ОС
                                     double end_cost = _itogi.FCB();
 
                                     // Residual value is the 01 debit balance minus the 02 credit
-                                    // balance, e.g. 100000 - 35000 = 65000. It stays 0 when there
-                                    // is no 02 row.
+                                    // balance, e.g. 100000 - 35000 = 65000. It equals the 01
+                                    // balance when there is no 02 row.
                                     Kmitem.EndCost = Kmitem.PriceBalance - end_cost; //сколько списана
                                 }
                             }
