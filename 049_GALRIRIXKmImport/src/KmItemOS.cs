@@ -10,7 +10,7 @@ namespace GALRIRIX.KmImport
         #region Data 
 
         /// <summary>
-        /// Holds first cost minus the credit of account 02, set only when both accounts are found.
+        /// Holds first cost minus the credit of account 02, set when account 01 is found.
         /// </summary>
         private double m_EndCost;
         private string m_IdentifierGroupOS;
