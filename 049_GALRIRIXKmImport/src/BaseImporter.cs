@@ -55,12 +55,9 @@ namespace GALRIRIX.KmImport
             while (_itogi.GetSubconto(1))
             {
 
-                if (SubcontoReference.IsGroup())
-                    continue;
-
                 // On success the reference is positioned on the found element, and callers then
                 // read its attributes directly.
-                if (SubcontoReference.FindByCode(_itogi.Subconto().Code, 0))
+                if (SubcontoReference.FindByCode(_itogi.Subconto().Code, 0) && !SubcontoReference.IsGroup())
                     return true;
 
 
