@@ -107,8 +107,8 @@ namespace GALRIRIX.Interop.Application1C.Import.Enum
             metadataEnum.Update(metadata.GetMetadataEnum(_EnumIdentifier));
             if (Interrupt)
                 return;
-            // Starts at 1 and stops before Count - 1. With a count of 5, items 1 to 3 are read.
-            for (int i = 1; i < (Convert.ToDouble(metadataEnum.Count()) - 1); i++)
+            // Item indexes are one-based: with a count of 5, items 1 to 5 are read.
+            for (int i = 1; i <= Convert.ToDouble(metadataEnum.Count()); i++)
             {
                 // itemEnum is reused and repositioned on each pass, while a new EnumItem is
                 // created per value.
