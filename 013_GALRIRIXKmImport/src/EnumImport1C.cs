@@ -16,14 +16,12 @@ namespace GALRIRIX.KmImport
             MetadataItemEnum EnumItem = new MetadataItemEnum(Server1C);
 
             Enum.Update(Metadata.GetMetadataEnum(EnumIdentifier));
-            // The enumeration count includes one slot that is not copied, so the array has one
-            // element fewer and the loop starts at 1. For Count = 4, items 1 to 3 fill indexes 0
-            // to 2. A count of 0 makes the array size negative and throws.
+            // Item indexes are one-based: for Count = 4, items 1 to 4 fill indexes 0 to 3.
             int Count = (int)Enum.Count();
 
-            IEnumItem[] EnumArr = new IEnumItem[Count - 1];
+            IEnumItem[] EnumArr = new IEnumItem[Count];
 
-            for (int i = 1; i < Count; i++)
+            for (int i = 1; i <= Count; i++)
             {
                 EnumItem.Update(Enum.ItemList(i));
 
