@@ -71,14 +71,13 @@ namespace GALRIRIX.KmImport
             _itogi.SelectAccounts();
             while (_itogi.GetAccount()) {
 
-                // Each account row overwrites the price, so with several account rows the last one
-                // wins rather than a sum.
-                aNomensread.PriceBalance = _itogi.FDB();
+                // Balances of all account rows are summed.
+                aNomensread.PriceBalance += _itogi.FDB();
 
                 // The quantity is read from the "A" balance only on accounts that keep quantities;
                 // otherwise Count stays 0.
                 if (_itogi.Account.IsAmount)
-                    aNomensread.Count = _itogi.FDB("A");
+                    aNomensread.Count += _itogi.FDB("A");
             
             }
             return aNomensread;
