@@ -78,13 +78,12 @@ namespace GALRIRIX.Interop.Application1C.Import.Km.Material
 					_itogi.SelectAccounts();
 					while (_itogi.GetAccount())
 					{
-                        // Assigned rather than added, so with several account rows the item keeps
-                        // the last row's values.
-                        kmItem.PriceBalance = _itogi.FDB();
+                        // Added rather than assigned, so balances of all account rows are summed.
+                        kmItem.PriceBalance += _itogi.FDB();
 						// Count is filled only for quantity-tracked accounts; otherwise it keeps
 						// its default.
 						if (_itogi.Account.IsAmount)
-							kmItem.Count = _itogi.FDB("A");
+							kmItem.Count += _itogi.FDB("A");
 					}
 					this.AddKmItem(kmItem);
 					this.OnAppendKmItem(kmItem);
