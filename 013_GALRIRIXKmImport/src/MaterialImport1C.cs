@@ -60,15 +60,14 @@ namespace GALRIRIX.KmImport
             currentItem.FullUnitName = rMeasureUnit.GetAttrib("ПолнНаименование").ToString().Trim();
 
             this._itogi.SelectAccounts();
-            // Each account overwrites the balance instead of adding to it, so only the last
-            // account's debit balance is kept; quantity is read only from accounts that keep
+            // Balances of all accounts are summed; quantity is read only from accounts that keep
             // quantity totals.
             while (this._itogi.GetAccount())
             {
-                currentItem.PriceBalance = this._itogi.FDB();
+                currentItem.PriceBalance += this._itogi.FDB();
 
                 if (this._itogi.Account.IsAmount)
-                    currentItem.Count = this._itogi.FDB("A");
+                    currentItem.Count += this._itogi.FDB("A");
             }
             
             return currentItem;
