@@ -49,8 +49,8 @@ namespace GARTARO.DBHelpers
             {
                 //Postgresql не поддерживает тип Money
                 (prm as NpgsqlParameter).NpgsqlDbType = NpgsqlDbType.Numeric;
-                (prm as NpgsqlParameter).Precision = 4; //19,4
-                (prm as NpgsqlParameter).Scale = 19;    //19,4
+                (prm as NpgsqlParameter).Precision = 19; //19,4
+                (prm as NpgsqlParameter).Scale = 4;    //19,4
 
                 return;
             }
