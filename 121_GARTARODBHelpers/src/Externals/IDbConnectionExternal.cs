@@ -25,8 +25,8 @@ namespace GARTARO.DBHelpers.Externals
             {
                 //Postgresql не поддерживает тип Money
                 (parameter as NpgsqlParameter).NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Numeric;
-                (parameter as NpgsqlParameter).Precision = 4; //19,4
-                (parameter as NpgsqlParameter).Scale = 19;    //19,4
+                (parameter as NpgsqlParameter).Precision = 19; //19,4
+                (parameter as NpgsqlParameter).Scale = 4;    //19,4
 
                 return;
             }
