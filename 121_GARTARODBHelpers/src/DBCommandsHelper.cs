@@ -156,8 +156,8 @@ namespace GARTARO.DBHelpers
                 if (prm.DbType == DbType.Currency)
                 {
                     (prm as NpgsqlParameter).NpgsqlDbType = NpgsqlDbType.Numeric;
-                    (prm as NpgsqlParameter).Precision = 4;
-                    (prm as NpgsqlParameter).Scale = 19;
+                    (prm as NpgsqlParameter).Precision = 19;
+                    (prm as NpgsqlParameter).Scale = 4;
                 }
             }
         }
