@@ -140,9 +140,8 @@ namespace GARTARO.Data.CS
             {
                 NpgsqlParameter npgsqlParameter = (NpgsqlParameter)param;
                 npgsqlParameter.NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Numeric;
-                // With precision 4 and scale 19 the scale exceeds the precision.
-                npgsqlParameter.Precision = 4;
-                npgsqlParameter.Scale = 19;
+                npgsqlParameter.Precision = 19;
+                npgsqlParameter.Scale = 4;
             }
             else if (IsNpgsqlConnection(command) && valueType == DbType.DateTime && param.Value is string)
             {
