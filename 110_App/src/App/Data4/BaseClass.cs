@@ -258,12 +258,12 @@ namespace App.Data4
             }
             else if (DbConnectionManager.GetConnectionKind(DbConnectionManager.Connection) == DbConnectionManager.ConnectionKind.Npgsql & dbType == DbType.Currency)
             {
-                // Currency is stored as Numeric on PostgreSQL. Precision 4 and scale 19 are set as
-                // written, and are the same values used in ToNpgsqlParameter.
+                // Currency is stored as Numeric on PostgreSQL. Precision 19 and scale 4 are the
+                // same values used in ToNpgsqlParameter.
                 NpgsqlParameter _NpgSQLParameter = (NpgsqlParameter)parameter;
                 _NpgSQLParameter.NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Numeric;
-                _NpgSQLParameter.Precision = 4;
-                _NpgSQLParameter.Scale = 19;
+                _NpgSQLParameter.Precision = 19;
+                _NpgSQLParameter.Scale = 4;
             }
             else
             {
@@ -466,8 +466,8 @@ namespace App.Data4
             if (tAccessParameter.NpgsqlDbType == NpgsqlTypes.NpgsqlDbType.Money)
             {
                 tAccessParameter.NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Numeric;
-                tAccessParameter.Precision = 4;
-                tAccessParameter.Scale = 19;
+                tAccessParameter.Precision = 19;
+                tAccessParameter.Scale = 4;
             }
 
             return tAccessParameter;
