@@ -102,8 +102,8 @@ namespace App.DocumentScanning
                 // Currency on Postgres is mapped to numeric instead of the DbType mapping.
                 NpgsqlParameter postgresParameter = (NpgsqlParameter)parameter;
                 postgresParameter.NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Numeric;
-                postgresParameter.Precision = 4;
-                postgresParameter.Scale = 19;
+                postgresParameter.Precision = 19;
+                postgresParameter.Scale = 4;
             }
             else
             {
