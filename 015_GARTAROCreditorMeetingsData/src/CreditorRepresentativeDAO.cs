@@ -299,8 +299,8 @@ namespace GARTARO.CreditorMeetings.Data
 
                     da.UpdateCommand.CommandText = cmdText.ToString();
                     da.UpdateCommand.Transaction = tr;
-                    da.UpdateCommand.AddParameterWithValue("@name", DbType.String, cr.FullName, _dbParamExtension);
-                    da.UpdateCommand.AddParameterWithValue("@document", DbType.String, cr.Document, _dbParamExtension);
+                    da.UpdateCommand.AddParameterWithValue("@name", DbType.String, cr.FullName == "ФИО представителя не указано" ? (object)DBNull.Value : cr.FullName, _dbParamExtension);
+                    da.UpdateCommand.AddParameterWithValue("@document", DbType.String, cr.Document == "Реквизиты документа не указаны" ? (object)DBNull.Value : cr.Document, _dbParamExtension);
                     da.UpdateCommand.AddParameterWithValue("@repr_id", DbType.Guid, cr.Id, _dbParamExtension);
 
                     da.UpdateCommand.ExecuteNonQuery();

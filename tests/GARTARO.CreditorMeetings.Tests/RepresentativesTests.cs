@@ -12,7 +12,7 @@ public class RepresentativesTests : IClassFixture<SchemaDatabase>
     public RepresentativesTests(SchemaDatabase db) { _db = db; }
 
     [Fact]
-    public void A_representative_is_listed_with_its_status()
+    public void A_representative_is_listed_with_its_status_and_an_edit_keeps_the_missing_document_empty()
     {
         Guid debtor = Guid.NewGuid(), manproc = Guid.NewGuid(), contact = Guid.NewGuid();
         using (var conn = _db.Open())
@@ -23,6 +23,11 @@ public class RepresentativesTests : IClassFixture<SchemaDatabase>
 
             var listed = Assert.Single(controller.GetByDebtorIdByCreditorContactId(debtor, contact));
             Assert.Equal(2, listed.Status);
+
+            listed.FullName = "Петров П. П.";
+            controller.UpdateRepresentative(listed);
+            Assert.Equal("Петров П. П.", _db.Scalar("SELECT name FROM AssemblyRepresentative WHERE repr_id = @p0", listed.Id));
+            Assert.Null(_db.Scalar("SELECT document FROM AssemblyRepresentative WHERE repr_id = @p0", listed.Id));
         }
     }
 }
