@@ -29,13 +29,13 @@ public class FieldValues
 	#endregion
 	#region Методы
 		/// <summary>
-		/// Prefers New when it is at least as long as Old, equal to it, or Old is empty. For
-		/// example Old "Ann" with New "Anna" gives "Anna". If Old is not null but New is,
-		/// New.Length throws.
+		/// Prefers New when it is longer than Old, equal to it, or Old is empty. For example Old
+		/// "Ann" with New "Anna" gives "Anna"; different values of equal length return false. If
+		/// Old is not null but New is, New.Length throws.
 		/// </summary>
 		public bool DefaultMerge()
 		{
-			if( Old == null || New.Length >= Old.Length || New == Old || Old == "" )
+			if( Old == null || New.Length > Old.Length || New == Old || Old == "" )
 			{
 				Merged = New;
 				return true;
