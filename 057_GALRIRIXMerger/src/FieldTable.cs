@@ -440,8 +440,8 @@ namespace GALRIRIX.Merger
 
         protected virtual void linkEdit_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            // Throws if no cell is current.
             Xceed.Grid.Cell currCell = grid.CurrentCell;
+            if (currCell == null) return;
             Xceed.Grid.DataRow currentRow = (Xceed.Grid.DataRow)currCell.ParentRow;
             FieldValues currentItem = (FieldValues)m_Fields.Fields[currentRow.Index];
             ResolveValues(currentItem);
