@@ -68,10 +68,10 @@ namespace GARTARO.MassReport.Forms.Forms.BackgroundTasks
         #region Вспомогательные методы
 
         /// <summary>
-        /// Reading Result on a faulted or cancelled task would throw, so this overload must only
-        /// run for tasks that completed successfully.
+        /// Reading Result on a faulted or cancelled task would throw, so it is read only for tasks
+        /// that completed successfully.
         /// </summary>
-        private void BrowserCallback(Task<string> t) => BrowserCallback(t, t.Result);
+        private void BrowserCallback(Task<string> t) => BrowserCallback(t, t.Status == TaskStatus.RanToCompletion ? t.Result : string.Empty);
 
         private void BrowserCallback(Task t) => BrowserCallback(t, string.Empty);
 
