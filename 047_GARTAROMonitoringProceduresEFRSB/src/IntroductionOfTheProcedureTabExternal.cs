@@ -203,14 +203,16 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure
         /// <returns></returns>
         public string GetData(string json)
         {
-            // Total count and page rows are filled from the same QueryModel, so both use one
-            // filter.
+            // Total count and page rows are filled from the same local query, so both use one
+            // filter, and an overlapping request cannot swap it.
             return TaskRunWithCallback(() =>
             {
-                UpdateQueryInfoByJson(json);
-                QueryModel.ItemsTotalCount = IntroductionOfTheProcedureTabController.GetItemsTotalCountByFilter(QueryModel);
-                QueryModel.TabItems = IntroductionOfTheProcedureTabController.GetDataByFilter(QueryModel);
-                return JsonConvert.SerializeObject(QueryModel);
+                var queryModel = JsonConvert.DeserializeObject<QueryInfo>(json);
+                UpdateFilterBySettings(queryModel);
+                queryModel.ItemsTotalCount = IntroductionOfTheProcedureTabController.GetItemsTotalCountByFilter(queryModel);
+                queryModel.TabItems = IntroductionOfTheProcedureTabController.GetDataByFilter(queryModel);
+                QueryModel = queryModel;
+                return JsonConvert.SerializeObject(queryModel);
             });
         }
 
