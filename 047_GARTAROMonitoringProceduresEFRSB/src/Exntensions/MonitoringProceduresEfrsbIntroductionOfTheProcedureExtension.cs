@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
+using System.Text.RegularExpressions;
 using System.Threading.Tasks;
 
 namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Exntensions
@@ -75,11 +76,10 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Exntensi
         /// <returns>Исправленное LIKE выражение</returns>
         public static string FixMaSqlLikeString(this string value)
         {
-            // Brackets are escaped first, otherwise the brackets added for % and _ would be
-            // escaped again.
+            // Each special character is bracketed once, so no added bracket is escaped again.
             if (string.IsNullOrEmpty(value))
                 return string.Empty;
-            return value.Replace("[", "[[]").Replace("]", "[]]").Replace("%", "[%]").Replace("_", "[_]");
+            return Regex.Replace(value, @"[\[\]%_]", "[$0]");
         }
     }
 }
