@@ -7,6 +7,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Linq;
 using System.Text;
+using System.Text.RegularExpressions;
 
 namespace GARTARO.MonitoringProcedures.ProcedureList.DAO
 {
@@ -555,8 +556,7 @@ namespace GARTARO.MonitoringProcedures.ProcedureList.DAO
         }
 
         /// <summary>
-        /// Brackets are escaped first, so the brackets added for % and _ are not escaped again.
-        /// Example: "a_b" becomes "a[_]b".
+        /// Each special character is bracketed once. Example: "a_b" becomes "a[_]b".
         /// </summary>
         private string FixLikeString(string likeString)
         {
@@ -564,10 +564,7 @@ namespace GARTARO.MonitoringProcedures.ProcedureList.DAO
                 return "";
 
             // Заменить здесь символы, которые используются в выражениях LIKE.
-            likeString = likeString.Replace("[", "[[]")
-                      .Replace("]", "[]]")
-                      .Replace("%", "[%]")
-                      .Replace("_", "[_]");
+            likeString = Regex.Replace(likeString, @"[\[\]%_]", "[$0]");
 
             return likeString;
         }
