@@ -4,6 +4,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.DAO
     using System.Collections.Generic;
     using System.Data;
     using System.Text;
+    using System.Text.RegularExpressions;
     using GARTARO.DBHelpers;
     using GARTARO.MonitoringProcedures.KommersantMessages.Models;
     using GARTARO.MonitoringProcedures.Seed;
@@ -429,13 +430,12 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.DAO
 
         /// <summary>
         /// Escapes LIKE wildcards by putting them in brackets, e.g. "50%_a" becomes "50[%][_]a".
-        /// "[" is replaced first so the brackets added later are not escaped again. Null gives an
-        /// empty string.
+        /// Each special character is bracketed once. Null gives an empty string.
         /// </summary>
         private string FixLikeString(string likeString)
         {
             if (likeString is null) return "";
-            likeString = likeString?.Replace("[", "[[]")?.Replace("]", "[]]")?.Replace("%", "[%]")?.Replace("_", "[_]");
+            likeString = Regex.Replace(likeString, @"[\[\]%_]", "[$0]");
             return likeString;
         }
 
