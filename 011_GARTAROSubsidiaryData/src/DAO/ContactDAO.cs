@@ -1,6 +1,7 @@
 using System;
 using System.Data;
 using System.Text;
+using System.Text.RegularExpressions;
 using GARTARO.Subsidiary.Data.Datasets;
 using GARTARO.DBHelpers;
 
@@ -278,10 +279,9 @@ namespace GARTARO.Subsidiary.Data.DAO
                 return new ContactDS();
 
             physicalName = physicalName.Trim(' ');
-            // This turns LIKE wildcards into bracketed literals, so "50%" becomes "50[%]". "["
-            // must be replaced first. Otherwise the brackets added by the later replacements would
-            // be escaped again.
-            physicalName = physicalName.Replace("[", "[[]").Replace("]", "[]]").Replace("%", "[%]").Replace("_", "[_]");
+            // This turns LIKE wildcards into bracketed literals, so "50%" becomes "50[%]". Each
+            // special character is bracketed once, so no added bracket is escaped again.
+            physicalName = Regex.Replace(physicalName, @"[\[\]%_]", "[$0]");
 
             StringBuilder sqlCmd = new StringBuilder();
 
@@ -354,7 +354,7 @@ namespace GARTARO.Subsidiary.Data.DAO
             if (String.IsNullOrEmpty(name))
                 return new ContactDS();
 
-            name = name.Replace("[", "[[]").Replace("]", "[]]").Replace("%", "[%]").Replace("_", "[_]");
+            name = Regex.Replace(name, @"[\[\]%_]", "[$0]");
 
             StringBuilder sqlCmd = new StringBuilder();
 
