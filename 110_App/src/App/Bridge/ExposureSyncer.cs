@@ -61,8 +61,8 @@ namespace App.Bridge
 		#endregion
 
 		/// <summary>
-		/// These three match the sign convention of string.Compare, so its result can be used
-		/// directly as the switch case.
+		/// These three match the sign convention of string.Compare, so the sign of its result can
+		/// be used as the switch case.
 		/// </summary>
 		private const int RemoteOnly = 1;
 
@@ -171,9 +171,7 @@ namespace App.Bridge
 		{
 			// A missing side counts as the other side only; the merge assumes both sequences are
 			// sorted by ID_Object in the order string.Compare uses.
-			int comparison = local == null ? RemoteOnly : (remote == null ? LocalOnly : string.Compare(local.ID_Object, remote.ID_Object));
-			// string.Compare is only specified by sign, so a result other than -1, 0 or 1 would
-			// match no case and leave both enumerators where they are.
+			int comparison = local == null ? RemoteOnly : (remote == null ? LocalOnly : Math.Sign(string.Compare(local.ID_Object, remote.ID_Object)));
 			switch (comparison)
 			{
 				case LocalOnly:
@@ -202,6 +200,7 @@ namespace App.Bridge
 		private void CompareDocuments(ОбъектКМ_для_экспозиции_digest local, ОбъектКМ_для_экспозиции_digest remote)
 		{
 			Dictionary<string, Документ_к_ОбъектуКМ> remoteDocuments = new Dictionary<string, Документ_к_ОбъектуКМ>();
+			if (remote.Документы != null)
 			foreach (Документ_к_ОбъектуКМ document in remote.Документы)
 			{
 				// Keyed by filename, so a later duplicate name replaces an earlier one.
@@ -209,6 +208,7 @@ namespace App.Bridge
 			}
 			List<string> localOnly = null;
 			Dictionary<string, Документ_к_ОбъектуКМ> localDocuments = new Dictionary<string, Документ_к_ОбъектуКМ>();
+			if (local.Документы != null)
 			foreach (Документ_к_ОбъектуКМ document in local.Документы)
 			{
 				localDocuments[document.filename] = document;
@@ -220,6 +220,7 @@ namespace App.Bridge
 				localOnly.Add(document.filename);
 			}
 			List<string> remoteOnly = null;
+			if (remote.Документы != null)
 			foreach (Документ_к_ОбъектуКМ document in remote.Документы)
 			{
 				if (localDocuments.ContainsKey(document.filename))
