@@ -12,19 +12,48 @@ using Xunit;
 namespace GALRIRIX.KmImport.Tests
 {
     /// <summary>
-    /// Balances of the estate import from 1C 7.7: an asset catalog with a group, an asset without
-    /// depreciation, and a material kept on two sub-accounts of account 10.
+    /// An infobase of 1C 7.7 in a new folder (see the stand-in's InfoBase for its file), registered
+    /// as the one 1C opens, and the host's provider opened on it.
     /// </summary>
-    public class KmImportBalancesTests : IDisposable
+    public abstract class Infobase1CTests : IDisposable
     {
         private const string Titles = @"Software\1C\1Cv7\7.7\Titles";
         private readonly string _folder = Path.Combine(Path.GetTempPath(), "km1c-" + Guid.NewGuid().ToString("N"));
-        private readonly App1CProvider _provider = new App1CProvider();
+        protected readonly App1CProvider _provider = new App1CProvider();
 
-        public KmImportBalancesTests()
+        protected Infobase1CTests(string infobase)
         {
             Directory.CreateDirectory(_folder);
-            File.WriteAllText(Path.Combine(_folder, "1Cv7.xml"), @"<infobase calculatedTo='2024-03-31'>
+            File.WriteAllText(Path.Combine(_folder, "1Cv7.xml"), infobase);
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(Titles))
+                key.SetValue(_folder, "Тестовая база");
+            _provider.OpenApp1C();
+        }
+
+        public void Dispose()
+        {
+            _provider.Dispose();
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(Titles))
+                key.DeleteValue(_folder, false);
+            Directory.Delete(_folder, true);
+        }
+
+        protected static List<IKmItem> ImportAll(BaseImporter engine)
+        {
+            var items = new List<IKmItem>();
+            for (IKmItem item = engine.GetNextKmItem(); item != null; item = engine.GetNextKmItem())
+                items.Add(item);
+            return items;
+        }
+    }
+
+    /// <summary>
+    /// Balances of the estate import from 1C 7.7: an asset catalog with a group, an asset without
+    /// depreciation, and a material kept on two sub-accounts of account 10.
+    /// </summary>
+    public class KmImportBalancesTests : Infobase1CTests
+    {
+        public KmImportBalancesTests() : base(@"<infobase calculatedTo='2024-03-31'>
   <enum name='ГруппыОС'><value id='Машины' present='Машины и оборудование'/></enum>
   <catalog name='ОсновныеСредства'>
     <attr name='Группа' type='Перечисление.ГруппыОС'/><attr name='ДатаПриобретения' type='d'/>
@@ -48,26 +77,8 @@ namespace GALRIRIX.KmImport.Tests
   <entry date='2022-01-10' debit='01' debitSubconto='ОсновныеСредства:003' credit='08' sum='200000'/>
   <entry date='2024-01-10' debit='10.1' debitSubconto='Материалы:M01' credit='60' sum='300' amount='30'/>
   <entry date='2024-01-12' debit='10.5' debitSubconto='Материалы:M01' credit='60' sum='200' amount='20'/>
-</infobase>");
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(Titles))
-                key.SetValue(_folder, "Тестовая база");
-            _provider.OpenApp1C();
-        }
-
-        public void Dispose()
+</infobase>")
         {
-            _provider.Dispose();
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(Titles))
-                key.DeleteValue(_folder, false);
-            Directory.Delete(_folder, true);
-        }
-
-        private static List<IKmItem> ImportAll(BaseImporter engine)
-        {
-            var items = new List<IKmItem>();
-            for (IKmItem item = engine.GetNextKmItem(); item != null; item = engine.GetNextKmItem())
-                items.Add(item);
-            return items;
         }
 
         [Fact]

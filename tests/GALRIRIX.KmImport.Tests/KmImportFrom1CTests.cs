@@ -1,9 +1,5 @@
 using System;
-using System.Collections.Generic;
-using System.IO;
-using GALRIRIX.Interop;
 using GALRIRIX.KmImport;
-using Microsoft.Win32;
 using Xunit;
 
 namespace GALRIRIX.KmImport.Tests
@@ -12,16 +8,9 @@ namespace GALRIRIX.KmImport.Tests
     /// Estate import from 1C 7.7 the way the host runs it: App1CProvider opens the infobase that 1C
     /// has registered, the importers query the bookkeeping totals and read the catalogs.
     /// </summary>
-    public class KmImportFrom1CTests : IDisposable
+    public class KmImportFrom1CTests : Infobase1CTests
     {
-        private const string Titles = @"Software\1C\1Cv7\7.7\Titles";
-        private readonly string _folder = Path.Combine(Path.GetTempPath(), "km1c-" + Guid.NewGuid().ToString("N"));
-        private readonly App1CProvider _provider = new App1CProvider();
-
-        public KmImportFrom1CTests()
-        {
-            Directory.CreateDirectory(_folder);
-            File.WriteAllText(Path.Combine(_folder, "1Cv7.xml"), @"<infobase calculatedTo='2024-03-31'>
+        public KmImportFrom1CTests() : base(@"<infobase calculatedTo='2024-03-31'>
   <enum name='ГруппыОС'>
     <value id='Здания' present='Здания'/><value id='Сооружения' present='Сооружения'/>
     <value id='Приборы' present='Приборы'/><value id='Машины' present='Машины и оборудование'/>
@@ -51,26 +40,8 @@ namespace GALRIRIX.KmImport.Tests
   <entry date='2024-02-01' debit='51' credit='62' creditSubconto='Контрагенты:005' sum='10000'/>
   <entry date='2024-02-10' debit='76' debitSubconto='Контрагенты:005' credit='91' sum='5000'/>
   <entry date='2024-02-11' debit='60.21' debitSubconto='Контрагенты:005' credit='52' sum='8000' currency='USD' currencySum='100'/>
-</infobase>");
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(Titles))
-                key.SetValue(_folder, "Тестовая база");
-            _provider.OpenApp1C();
-        }
-
-        public void Dispose()
+</infobase>")
         {
-            _provider.Dispose();
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(Titles))
-                key.DeleteValue(_folder, false);
-            Directory.Delete(_folder, true);
-        }
-
-        private static List<IKmItem> ImportAll(BaseImporter engine)
-        {
-            var items = new List<IKmItem>();
-            for (IKmItem item = engine.GetNextKmItem(); item != null; item = engine.GetNextKmItem())
-                items.Add(item);
-            return items;
         }
 
         [Fact]
