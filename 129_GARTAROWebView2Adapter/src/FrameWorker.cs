@@ -118,8 +118,8 @@ namespace GARTARO.WebView2Adapter
             }
             else
             {
-                // Port, path and query are dropped, and only scheme and host are kept.
-                return $"{uri.Scheme}://{uri.Host}";
+                // Path and query are dropped; scheme, host and a non-default port are kept.
+                return $"{uri.Scheme}://{uri.Authority}";
             }
         }
         private void HandleArgumentException(object rawObject, IEnumerable<string> origins, ArgumentException innerException)
