@@ -543,6 +543,7 @@ namespace valvinia
 			{
 				HttpWebResponse errorResponse = ex.Response as HttpWebResponse;
 				status = errorResponse == null ? 0 : errorResponse.StatusCode;
+				errorResponse?.Close();
 				throw logged(new HttpResponseException("can not read response", request.RequestUri.OriginalString, status, "", ex));
 			}
 		}
