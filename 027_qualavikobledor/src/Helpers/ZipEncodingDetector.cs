@@ -68,12 +68,12 @@ namespace qualavik.obledor.Helpers
                 // fallback encoding.
                 return false;
             }
-            if (entry.Name == null)
+            if (entry.FullName == null)
             {
                 return false;
             }
 
-            foreach (char s in entry.Name.ToCharArray())
+            foreach (char s in entry.FullName.ToCharArray())
             {
                 if (IsSpecialUTFErrorEncodingCharacter(s))
                 {
