@@ -442,6 +442,7 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank.UI
             x *= 25.4f;
             float y = (float)((((double)point.Y) / ((double)scale.Y)) / ((double)graphics.DpiY));
             y *= 25.4f;
+            graphics.Dispose();
             return new System.Drawing.PointF(x, y);
         }
 
