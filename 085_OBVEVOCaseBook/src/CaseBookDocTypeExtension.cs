@@ -68,12 +68,12 @@ namespace OBVEVO.CaseBook
         static string TrimSecondPartInBrackets(string name)
         {
             // Cuts from the first '(' to the end, but only when the name ends with ')'. For
-            // example, "Определение (о принятии)" becomes "Определение " with its trailing space
-            // kept. That space then fails the exact comparison later on.
+            // example, "Определение (о принятии)" becomes "Определение" with trailing whitespace
+            // removed.
             if (name.EndsWith(")") && name.Contains('('))
             {
                 int start = name.IndexOf('(');
-                name = name.Remove(start, name.Length - start);
+                name = name.Remove(start, name.Length - start).TrimEnd();
             }
             return name;
         }
