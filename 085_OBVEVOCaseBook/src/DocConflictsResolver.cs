@@ -36,6 +36,7 @@ namespace OBVEVO.CaseBook
         {
             var dict1 = GetDictionaryByFilePath(docsList1);
             var dict2 = GetDictionaryByFilePath(docsList2);
+            var usedPaths = new HashSet<string>();
 
             foreach (var value in dict1.Values)
             {   
@@ -47,9 +48,10 @@ namespace OBVEVO.CaseBook
                     do
                     {
                         filePath = DocRenamer.MarkFileAsDuplicate(filePath);
-                    } while (dict1.ContainsKey(filePath));
+                    } while (dict1.ContainsKey(filePath) || usedPaths.Contains(filePath));
                 }
                 value.FilePath = filePath;
+                usedPaths.Add(filePath);
             }
             return dict1;
         }
