@@ -287,8 +287,8 @@ namespace OBVEVO.CaseBook.DataMartAuthForm
             InitializeComponent();
             // Set after InitializeComponent so that these DPI scaling values override the
             // font-based scaling the designer code sets.
-            AutoScaleDimensions = new System.Drawing.SizeF(120, 120);
             AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi;
+            AutoScaleDimensions = new System.Drawing.SizeF(96, 96);
             GoogleAnalytics.Instance().SendScreen(Text);
         }
 
