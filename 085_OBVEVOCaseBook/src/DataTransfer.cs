@@ -508,10 +508,6 @@ namespace OBVEVO.CaseBook
                         uploadResult = DataMartClient.Upload(uploadInfo);
                         var uploadEnd = DateTime.Now;
                         logger.Debug("Окончание Datamart Upload");
-                        // The hash is saved right after the call returns, even when the server
-                        // reports error_text. A later run then sees the data as current and sends
-                        // no archive.
-                        DataExchangeBO.UpdateDataMartFileHash(procedureInfo.DataMartFileHash, procedureInfo.ManProcID);
                         
                         // A null archive means the data was unchanged. The upload then only marks
                         // it as current on the server, and the messages differ for that case.
@@ -547,7 +543,8 @@ namespace OBVEVO.CaseBook
                             // These credentials come from the upload response. CaseBookAuth later
                             // picks the first procedure with AllowCTB and ExportedToDataMart and
                             // logs in with them, so only a successful upload in this same run
-                            // enables court downloads.
+                            // enables court downloads. The file hash is saved only here too.
+                            DataExchangeBO.UpdateDataMartFileHash(procedureInfo.DataMartFileHash, procedureInfo.ManProcID);
                             procedureInfo.ExportedToDataMart = true;
                             procedureInfo.Login = uploadResult.login;
                             procedureInfo.Password = uploadResult.password;
@@ -1943,7 +1940,8 @@ namespace OBVEVO.CaseBook
                         string linkedFileName = Path.GetFileName(bndFileName.Replace(".bnd", ""));
                         string bndFilePath = match[0].ToString();
                         linkedFilePath = bndFilePath.Replace(".bnd", "");
-                        long linkedFileSize = long.Parse(match[1].ToString());
+                        FileInfo linkedFile = new FileInfo(linkedFilePath);
+                        long linkedFileSize = linkedFile.Exists ? linkedFile.Length : -1;
 
                         BndFileModel bndFile;
                         string bndContent = string.Empty;
@@ -2218,6 +2216,9 @@ namespace OBVEVO.CaseBook
                 {
                     res = null; break;
                 }
+
+                if (res.portion == null)
+                    break;
 
                 foreach (var item in res.portion)
                 {
