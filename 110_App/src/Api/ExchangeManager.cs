@@ -432,8 +432,6 @@ namespace Api
 					uploadResponce = this.DatamartClient.Upload(info);
 					DateTime now = DateTime.Now;
 					Log.Debug(StringTable.LocalText317());
-					// Runs after every upload call that did not throw, whatever the response says.
-					DataExchangeBO.UpdateDataMartFileHash(procedureInfo.DataMartFileHash, procedureInfo.ManProcID);
 					// The three-way split covers: response with an archive, where the error text
 					// decides success; response without an archive, metadata only; and no response
 					// at all, which is turned into a generic exception and falls to no catch here,
@@ -460,10 +458,11 @@ namespace Api
 					{
 						throw new Exception(StringTable.LocalText322());
 					}
-					// The procedure is marked exported, and the returned login and password are
-					// stored on it, only when the server sent no error text.
+					// The file hash is saved, the procedure is marked exported, and the returned
+					// login and password are stored on it, only when the server sent no error text.
 					if (uploadResponce != null && string.IsNullOrEmpty(uploadResponce.error_text))
 					{
+						DataExchangeBO.UpdateDataMartFileHash(procedureInfo.DataMartFileHash, procedureInfo.ManProcID);
 						procedureInfo.ExportedToDataMart = true;
 						procedureInfo.Login = uploadResponce.login;
 						procedureInfo.Password = uploadResponce.password;
@@ -1457,9 +1456,9 @@ namespace Api
 						string text2 = item[0].ToString();
 						string path = text2.Replace(StringTable.LocalText449(), StringTable.LocalText81());
 						text = path;
-						// A size that does not parse throws, and only that entry is skipped by the
-						// catch below.
-						long num2 = long.Parse(item[1].ToString());
+						// The size of the data file itself, or -1 while it is not yet synced.
+						FileInfo fileInfo = new FileInfo(path);
+						long num2 = fileInfo.Exists ? fileInfo.Length : -1;
 						string text3 = string.Empty;
 						OBVEVO.DataExchange.DataTransferForm.ContentSyncModel.BndFileModel model;
 						try
@@ -1534,7 +1533,7 @@ namespace Api
 								string text8 = Path.Combine(text7, fileName);
 								string path2 = Path.Combine(text7, fileName2);
 								text7 = string.Empty;
-								// Copies only when the size in the index equals the size declared
+								// Copies only when the data file's size equals the size declared
 								// in the metadata, and the metadata has not already been placed.
 								// That placed metadata file acts as the marker that prevents
 								// repeat imports. It is copied last, after the data file is
@@ -1715,6 +1714,10 @@ namespace Api
 					digest = null;
 					// Breaking leaves digest null, and the while condition is never evaluated
 					// after a break.
+					break;
+				}
+				if (digest.portion == null)
+				{
 					break;
 				}
 				foreach (gartaro.datamart.ОбъектКМ_для_экспозиции_digest item in digest.portion)
