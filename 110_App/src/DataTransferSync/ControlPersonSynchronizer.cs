@@ -320,8 +320,8 @@ namespace DataTransferSync
         }
 
         /// <summary>
-        /// Checks one procedure's task. When the persons are saved, or the task has expired, the
-        /// procedure is added to toRemove. Still-running statuses count as success and stay queued
+        /// Checks one procedure's task. When the persons are saved, or the task has expired or
+        /// failed, the procedure is added to toRemove. Still-running statuses count as success and stay queued
         /// for the next round.
         /// </summary>
         private bool TransferLogic(ControlPersonTaskClient mimelioClient, GARTARO.Subsidiary.Data.BO.MimelioControlPersonBO ControlPersonDA, DataTransferProcedureInfo info, List<DataTransferProcedureInfo> toRemove)
@@ -374,8 +374,15 @@ namespace DataTransferSync
 
                         result = false;
                         break;
-                    // Error and in-progress statuses return true and the procedure stays queued,
-                    // so an Error task is re-polled until the rounds run out.
+                    case ControlPersonTaskStatuses.Error:
+                        // The task id is cleared and the failure time recorded, which starts the 24-hour
+                        // back-off, and polling stops.
+                        ControlPersonDA.DeleteMimelioSavedTaskData(ManProcID);
+                        ControlPersonDA.SaveMimelioControlPersonLoadDateIfFail(ManProcID, info.DebtorInfo.INN, info.DebtorInfo.OGRN, DateTime.Now);
+                        toRemove.Add(info);
+                        result = false;
+                        break;
+                    // In-progress statuses return true and the procedure stays queued.
                     default:
                         result = true;
                         break;
