@@ -13,8 +13,8 @@ using static GARTARO.ReportPreviewPersonal.Report;
 namespace OBVEVO.CaseBook.Report.Xml
 {
     /// <summary>
-    /// Builds the XML for a manager report on an individual. Unlike ReportInfoXmlBuilder, the
-    /// result here is returned without calling Validate.
+    /// Builds the XML for a manager report on an individual and validates it, as
+    /// ReportInfoXmlBuilder does.
     /// </summary>
     public class PhysicalReportInfoXmlBuilder
     {
@@ -56,6 +56,9 @@ namespace OBVEVO.CaseBook.Report.Xml
                 using (MemoryStream xmlStream = Serialize(data))
                 {
                     xmlStream.Position = 0;
+
+                    // A schema failure only logs; validation errors reach the caller.
+                    Validate(xmlStream);
 
                     xmlStream.Position = 0;
 
