@@ -57,6 +57,8 @@ namespace OBVEVO.DataExchange.Report.Xml
                     // Rewinds the stream before copying; ToArray copies the whole buffer whatever
                     // the position.
                     stream.Position = 0;
+                    // A schema failure only logs; validation errors reach the caller.
+                    Validate(stream);
                     stream.Position = 0;
                     return stream.ToArray();
                 }
