@@ -144,16 +144,14 @@ namespace OBVEVO.DataExchange.Xml
             {
                 //отбрасываем кредиторов в не подлежащих исключению очередях
                 Кредитор_Тип creditorModel = null;
+                // Queues 11 to 15 and 100 are skipped on every row of a creditor.
+                if ((registryRow.QueueNo >= 11 && registryRow.QueueNo <= 15) || registryRow.QueueNo == 100)
+                {
+                    continue;
+                }
+
                 if (!creditorsDictionary.ContainsKey(registryRow.CreditorId))
                 {
-                    // Queues 11 to 15 and 100 are skipped, but only on a creditor's first row;
-                    // once a creditor is in the dictionary, rows from these queues are still
-                    // added.
-                    if ((registryRow.QueueNo >= 11 && registryRow.QueueNo <= 15) || registryRow.QueueNo == 100)
-                    {
-                        continue;
-                    }
-
                     var contact = AddressRepository.LoadByKey(registryRow.CreditorId, null, null);
                     // Creditors with no contact record are skipped and are not stored, so each
                     // later row of that creditor tries the lookup again.
@@ -509,7 +507,7 @@ namespace OBVEVO.DataExchange.Xml
                     paymentInfo.Реестр = new Реестр_Тип();
                     paymentInfo.Реестр.Внесено = new Реестр_документ_Тип();
                     paymentInfo.Реестр.Внесено.Дата = payment.CreatedDate.ToString("dd.MM.yyyy");
-                    paymentInfo.Реестр.Внесено.Основание = payment.Code;
+                    paymentInfo.Реестр.Внесено.Основание = payment.IsColDNull() ? null : payment.Code;
                 }
 
                 histories.Add(paymentInfo);
