@@ -65,7 +65,7 @@ namespace OBVEVO.DataExchange.Xml
 
         /// <summary>
         /// Defaults to organisation, so without a call to FillCreditorContact the Организация
-        /// element is chosen, even if it is null.
+        /// element is chosen, unless it is null and FL is set.
         /// </summary>
         public Кредитор_Тип()
         {
@@ -75,16 +75,16 @@ namespace OBVEVO.DataExchange.Xml
         #region ShouldSerialize
         /// <summary>
         /// Only one of Organization and FL is ever written, picked by IsOrganization as the schema
-        /// choice requires.
+        /// choice requires; FL is written instead when Organization is null and FL is set.
         /// </summary>
         public bool ShouldSerializeOrganization()
         {
-            return IsOrganization;
+            return IsOrganization && (Organization != null || FL == null);
         }
 
         public bool ShouldSerializeFL()
         {
-            return !IsOrganization;
+            return !ShouldSerializeOrganization();
         }
 
         public bool ShouldSerializePostAdress()
