@@ -62,8 +62,8 @@ namespace App.CreditorDemands
 			InitializeComponent();
 			// This runs after InitializeComponent, so it overrides the font-based scaling set
 			// there.
-			base.AutoScaleDimensions = new System.Drawing.SizeF(120f, 120f);
 			base.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi;
+			base.AutoScaleDimensions = new System.Drawing.SizeF(96f, 96f);
 			ReportUploader.GetInstance().Reset(base.Text);
 		}
 
