@@ -34,10 +34,9 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Helpers
         {
             if (!string.IsNullOrEmpty(dateValue))
             {
-                // Parsing uses the current culture, so the dd.MM.yyyy strings from GetDateString
-                // read back correctly only where that culture accepts day-first dates. An
-                // unparsable string throws.
-                return DateTime.Parse(dateValue);
+                // The dd.MM.yyyy strings from GetDateString are read in that fixed order, whatever
+                // the culture. An unparsable string throws.
+                return DateTime.ParseExact(dateValue, "d.M.yyyy", System.Globalization.CultureInfo.InvariantCulture);
             }
 
             return null;
