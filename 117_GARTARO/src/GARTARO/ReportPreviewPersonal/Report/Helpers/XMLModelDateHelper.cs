@@ -16,13 +16,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.Helpers
         }
 
         /// <summary>
-        /// Parsing follows the current culture, and text that is not a date throws.
+        /// Parsing reads the fixed day.month.year order, and text that is not such a date throws.
         /// </summary>
         public static DateTime? SetDate(string dateValue)
         {
             return string.IsNullOrEmpty(dateValue)
                 ? null
-                : (DateTime?)DateTime.Parse(dateValue);
+                : (DateTime?)DateTime.ParseExact(dateValue, "d.M.yyyy", System.Globalization.CultureInfo.InvariantCulture);
         }
     }
 }
