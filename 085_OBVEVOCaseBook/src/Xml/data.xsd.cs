@@ -191,7 +191,7 @@ namespace OBVEVO.CaseBook.Xml {
         public static System.DateTime? SetDate(string dateValue) {
             return string.IsNullOrEmpty(dateValue)
                        ? null
-                       : (System.DateTime?)System.DateTime.Parse(dateValue);
+                       : (System.DateTime?)System.DateTime.ParseExact(dateValue, "d.M.yyyy", System.Globalization.CultureInfo.InvariantCulture);
         }
     }
 }
