@@ -418,15 +418,14 @@ namespace OBVEVO.DataExchange.Xml
         }
 
         /// <summary>
-        /// DateTime.Parse uses the current thread culture, so reading "05.03.2021" back relies on a
-        /// culture that puts the day first. Invalid text throws FormatException, which then fails
-        /// deserialization.
+        /// Reads "05.03.2021" back in that fixed day.month.year order, whatever the culture. Invalid
+        /// text throws FormatException, which then fails deserialization.
         /// </summary>
         public static DateTime? SetDate(string dateValue)
         {
             if (!string.IsNullOrEmpty(dateValue))
             {
-                return DateTime.Parse(dateValue);
+                return DateTime.ParseExact(dateValue, "d.M.yyyy", System.Globalization.CultureInfo.InvariantCulture);
             }
             else
             {
