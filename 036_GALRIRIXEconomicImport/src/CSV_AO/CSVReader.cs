@@ -15,6 +15,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
     {
         private StreamReader m_file;
         private int m_count;
+        private long m_dataStart;
 
         private List<string> m_items;
         private List<string> m_headers;
@@ -90,7 +91,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
         public System.Collections.IEnumerable GetExactRows(int FromRow)
         {
             // Moves the stream back so the pass starts again from the first line of the file.
-            m_file.BaseStream.Position = 0;
+            m_file.BaseStream.Position = m_dataStart;
             // ReadLine counts lines from 1, so FromRow = 1 skips line 1 and starts with line 2.
             StartWithLineNumber = FromRow + 1;
             foreach (List<string> myList in ReadLine())
@@ -179,8 +180,10 @@ namespace GALRIRIX.Economic.Import.CSV_AO
                     break;
                 }
             }
+            m_dataStart = m_file.BaseStream.Position;
 
-            // Init counts every line, the header included, and leaves the position at 0.
+            // Init counts every line, the header included, and leaves the position after the byte
+            // order mark.
             Init();
 
             // These values must be set before ParseLine reads the header, because parsing depends
@@ -192,8 +195,9 @@ namespace GALRIRIX.Economic.Import.CSV_AO
             m_headers = ParseLine(m_file.ReadLine());
             
             // The reader buffers text ahead of the stream. Without the discard, later ReadLine
-            // calls would return that buffered text instead of starting over from byte 0.
-            m_file.BaseStream.Position = 0;
+            // calls would return that buffered text instead of starting over after the byte order
+            // mark.
+            m_file.BaseStream.Position = m_dataStart;
             m_file.DiscardBufferedData();
             
             
@@ -206,14 +210,14 @@ namespace GALRIRIX.Economic.Import.CSV_AO
         {
             // Counts every line to the end of the stream, empty lines included.
             var line = 0;
-            m_file.BaseStream.Position = 0; 
+            m_file.BaseStream.Position = m_dataStart;
             while (!m_file.EndOfStream)
             {
                 var readLine = m_file.ReadLine();
                 if (readLine != null) line++;
             }
 
-            m_file.BaseStream.Position = 0;
+            m_file.BaseStream.Position = m_dataStart;
             this.m_count = line;
         }
 
@@ -278,8 +282,9 @@ namespace GALRIRIX.Economic.Import.CSV_AO
                     i++;
                     while (true)
                     {
-                        if (str.Length - 1 == i || (str[i] == LimiterString && (str[i + 1]) == Delimiter))
+                        if (str.Length - 1 <= i || (str[i] == LimiterString && (str[i + 1]) == Delimiter))
                         {
+                            i = Math.Min(i, str.Length - 1);
                             break;
                         }
 
