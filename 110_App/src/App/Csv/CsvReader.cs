@@ -20,6 +20,8 @@ namespace App.Csv
 
         private int lineCount;
 
+        private long dataStart;
+
         private List<string> currentRecord;
 
         private List<string> first_line_values_cache;
@@ -78,11 +80,11 @@ namespace App.Csv
 
         /// <summary>
         /// A start of n skips n lines before the first yielded record, since LinesPerRecord is set
-        /// to n + 1. Position is set back to zero, but the reader's buffered data is left as it is.
+        /// to n + 1. Position is set back to the data start, but the reader's buffered data is left as it is.
         /// </summary>
         public IEnumerable Items(int start)
         {
-            reader.BaseStream.Position = 0L;
+            reader.BaseStream.Position = dataStart;
             LinesPerRecord = start + 1;
             foreach (List<string> item in ReadRecordLines())
             {
@@ -173,6 +175,7 @@ namespace App.Csv
                     break;
                 }
             }
+            dataStart = reader.BaseStream.Position;
             // The delimiter, quote and line options are still unset here, but counting lines does
             // not depend on them.
             CalculateRows();
@@ -184,7 +187,7 @@ namespace App.Csv
             // to Parse.
             first_line_values_cache = Parse(reader.ReadLine());
             // Rewinds and drops the buffered text, so the next pass starts from the first line.
-            reader.BaseStream.Position = 0L;
+            reader.BaseStream.Position = dataStart;
             reader.DiscardBufferedData();
         }
 
@@ -204,7 +207,7 @@ namespace App.Csv
         private void CalculateRows()
         {
             int num = 0;
-            reader.BaseStream.Position = 0L;
+            reader.BaseStream.Position = dataStart;
             while (!reader.EndOfStream)
             {
                 if (reader.ReadLine() != null)
@@ -212,7 +215,7 @@ namespace App.Csv
                     num++;
                 }
             }
-            reader.BaseStream.Position = 0L;
+            reader.BaseStream.Position = dataStart;
             lineCount = num;
         }
 
@@ -257,8 +260,9 @@ namespace App.Csv
                     i++;
                     while (true)
                     {
-                        if (line.Length - 1 == i || (line[i] == Quote && line[i + 1] == Delimiter))
+                        if (line.Length - 1 <= i || (line[i] == Quote && line[i + 1] == Delimiter))
                         {
+                            i = Math.Min(i, line.Length - 1);
                             break;
                         }
                         if (line[i] == Quote && line[i + 1] == Quote)
