@@ -40,6 +40,7 @@ namespace GALRIRIX.Economic.Import
 		private static bool m_bRunning = false;
 		private static ISource m_source;
 		private static DataTable m_table;
+		private static System.Exception m_error;
 		private static int m_iMaxRowInTable;
 		public const int MaxRowInTable = 50;
 		public delegate void FirstLineDoubleClickHandler();
@@ -416,6 +417,13 @@ namespace GALRIRIX.Economic.Import
 			// messages, so the UI stays responsive, but the call does not return until the worker
 			// clears m_bRunning. The source and table pass through static fields, so only one fill
 			// can be in flight at a time.
+			// A fill started earlier (reached again through DoEvents) is allowed to finish first.
+			while (m_bRunning)
+			{
+				System.Threading.Thread.Sleep(10);
+				System.Windows.Forms.Application.DoEvents();
+			}
+			m_error = null;
 			m_bRunning = true;
 			m_source = source;
 			m_table = table;
@@ -429,6 +437,10 @@ namespace GALRIRIX.Economic.Import
 			}
 			m_source = null;
 			m_table = null;
+			System.Exception error = m_error;
+			m_error = null;
+			if (error != null)
+				throw error;
 		}
 		public static void FillDataTableFragment_Threaded()
 		{
@@ -463,6 +475,10 @@ namespace GALRIRIX.Economic.Import
 			{
 				_logger.Error(duplicateNameException);
 				MessageBox.Show("Заголовки колонок в таблице дублируются!\n", "Не корректные данные", MessageBoxButtons.OK, MessageBoxIcon.Error);
+			}
+			catch (System.Exception exception)
+			{
+				m_error = exception;
 			}
 			finally
 			{
