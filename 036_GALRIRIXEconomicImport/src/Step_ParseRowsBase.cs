@@ -459,7 +459,7 @@ namespace GALRIRIX.Economic.Import
 
 				this.btnSubjectSelect(0);
 			}
-			catch(Exception e) { System.Console.WriteLine(e.ToString()); }
+			catch(Exception e) { System.Console.WriteLine(e.ToString()); MessageBox.Show(e.Message); }
 		}
 
 		private void SrcTableLoad(int LineNo)
@@ -492,6 +492,7 @@ namespace GALRIRIX.Economic.Import
 			this.Settings_FillDataTable_Source = source;
 			this.Settings_FillDataTable_Table = table;
 			this.Settings_FillDataTable_LineNo = LineNo;
+			this.Settings_FillDataTable_Error = null;
 			System.Threading.Thread thr =  new Thread(new System.Threading.ThreadStart(this.FillDataTable_Threaded));						
 			thr.Start();
 
@@ -515,6 +516,10 @@ namespace GALRIRIX.Economic.Import
 				this.StepAssembly.HideWaiter();
 			}
 
+			Exception error = this.Settings_FillDataTable_Error;
+			this.Settings_FillDataTable_Error = null;
+			if (error != null)
+				throw new InvalidOperationException(error.Message, error);
 		}
 
 		public void FillDataTable_Threaded()
@@ -546,11 +551,14 @@ namespace GALRIRIX.Economic.Import
 						break;
 				}
 			}
+			catch (Exception exception)
+			{
+				this.Settings_FillDataTable_Error = exception;
+			}
 			finally
 			{
 				// Cleared in finally so the waiting loop always ends, even when reading the source
-				// throws; the exception then ends the worker thread and nothing reports it to the
-				// caller.
+				// throws; the exception is then rethrown to the waiting caller.
 				this.Settings_FillDataTable_IsThreadWorking = false;
 			}
 		}
@@ -644,6 +652,8 @@ namespace GALRIRIX.Economic.Import
 
 		private void btnApproveAll_Click(object sender, System.EventArgs e)
 		{
+			if (this.Settings_FillDataTable_IsThreadWorking)
+				return;
 			this.ApproveAll();
 			this.GridUpdateStatuses();
 			this.grid.Refresh();
@@ -913,6 +923,8 @@ namespace GALRIRIX.Economic.Import
 
 		private void btnOkAll_Click(object sender, System.EventArgs e)
 		{
+			if (this.Settings_FillDataTable_IsThreadWorking)
+				return;
 			this.DoOkAll();			
 			if (typeof(IStepAssembly).IsAssignableFrom(this.pnl.Parent.GetType()))	
 			{
@@ -960,6 +972,7 @@ namespace GALRIRIX.Economic.Import
 		private System.Data.DataTable Settings_FillDataTable_Table;
 		private int Settings_FillDataTable_LineNo;
 		private bool Settings_FillDataTable_cutBlock;
+		private Exception Settings_FillDataTable_Error;
 
 		private void lblsrc_TextChanged(object sender, System.EventArgs e)
 		{
