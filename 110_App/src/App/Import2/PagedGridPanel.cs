@@ -41,6 +41,8 @@ namespace App.Import2 {
 
         private bool loadLimited;
 
+        private System.Exception loadError;
+
         private ReportRow previousRow;
 
         private ReportRow currentRow;
@@ -368,6 +370,7 @@ namespace App.Import2 {
                 SelectRow(0);
             } catch (System.Exception ex) {
                 System.Console.WriteLine(ex.ToString());
+                System.Windows.Forms.MessageBox.Show(ex.Message);
             }
         }
 
@@ -397,6 +400,7 @@ namespace App.Import2 {
             loadSource = source;
             loadTable = target;
             loadStart = start;
+            loadError = null;
             System.Threading.Thread worker = new System.Threading.Thread(LoadRowsWorker);
             worker.Start();
             // The loop exits only when the worker's finally block clears the flag. That happens
@@ -410,6 +414,11 @@ namespace App.Import2 {
             loadSource = null;
             loadTable = null;
             if (Host != null) { Host.RestoreCursor(); }
+            System.Exception error = loadError;
+            loadError = null;
+            if (error != null) {
+                throw new System.InvalidOperationException(error.Message, error);
+            }
         }
         
         /// <summary>
@@ -436,6 +445,8 @@ namespace App.Import2 {
                     }
                 }
                 return;
+            } catch (System.Exception ex) {
+                loadError = ex;
             } finally {
                 loading = false;
             }
@@ -514,6 +525,9 @@ namespace App.Import2 {
         }
         
         private void OnCheckClick(object sender, System.EventArgs e) {
+            if (loading) {
+                return;
+            }
             ApplyFilter();
             UpdateStatusCells();
             grid.Refresh();
@@ -782,6 +796,9 @@ namespace App.Import2 {
         /// read contentPanel.Parent, so they expect the panel to be parented.
         /// </summary>
         private void OnLoadAllClick(object sender, System.EventArgs e) {
+            if (loading) {
+                return;
+            }
             Reload();
             if (typeof(IEditorSession).IsAssignableFrom(contentPanel.Parent.GetType())) {
                 ((IEditorSession)(contentPanel.Parent)).Close();
