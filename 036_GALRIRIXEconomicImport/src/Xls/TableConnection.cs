@@ -24,16 +24,24 @@ namespace GALRIRIX.Economic.Import.Xls
         public TableConnection(string FileName)
         {            
             application = new ExcelApplication();
-            using (application.BookmarkThreadCulture())
+            try
             {
-                // Turns off Excel's own dialogs while files are opened and closed.
-                application.DisplayAlerts = false;
-
-                log.Info(string.Format("open \"{0}\"", FileName));
-                using (ExcelWorkbooks books = application.Workbooks())
+                using (application.BookmarkThreadCulture())
                 {
-                    workbook = books.OpenWorkbook(FileName);
+                    // Turns off Excel's own dialogs while files are opened and closed.
+                    application.DisplayAlerts = false;
+
+                    log.Info(string.Format("open \"{0}\"", FileName));
+                    using (ExcelWorkbooks books = application.Workbooks())
+                    {
+                        workbook = books.OpenWorkbook(FileName);
+                    }
                 }
+            }
+            catch
+            {
+                Dispose();
+                throw;
             }
         }
         #endregion
