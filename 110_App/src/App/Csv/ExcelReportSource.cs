@@ -21,17 +21,25 @@ namespace App.Csv
             // culture.
             host = new ExcelHost();
 
-            using (host.BeginCultureScope())
+            try
             {
-                host.SetVisible(false);
-
-                Log.Info(string.Format(StringTable.OpeningFileFormat(), fileName));
-                
-                using (ExcelApplication application = host.GetApplicationWrapper())
+                using (host.BeginCultureScope())
                 {
-                    // The workbook is kept; the application wrapper is released at once.
-                    workbook = application.GetProperty(fileName);
+                    host.SetVisible(false);
+
+                    Log.Info(string.Format(StringTable.OpeningFileFormat(), fileName));
+                    
+                    using (ExcelApplication application = host.GetApplicationWrapper())
+                    {
+                        // The workbook is kept; the application wrapper is released at once.
+                        workbook = application.GetProperty(fileName);
+                    }
                 }
+            }
+            catch
+            {
+                Dispose();
+                throw;
             }
         }
 
