@@ -155,9 +155,8 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		/// <returns>Уровень счета в плане счетов</returns>
 		public int Level ()
 		{
-			// This is a direct unboxing cast, so it works only if the object returns a boxed int.
-			// SubcontoCount uses Convert.ToInt32, which also accepts a double.
-			return (int)InvokeMethod("Level");
+			// Convert.ToInt32, as in SubcontoCount, accepts the double the object returns.
+			return System.Convert.ToInt32(InvokeMethod("Level"));
 		}
 
 		/// <summary>
@@ -181,8 +180,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 
 		public int SelectGroup(bool Flag)
 		{
-			// The result is unboxed directly, as in Level.
-			return (int)InvokeMethod("SelectGroup", TypesUtils.BoolToDouble(Flag));
+			return System.Convert.ToInt32(InvokeMethod("SelectGroup", TypesUtils.BoolToDouble(Flag)));
 		}
 
 		public bool BelongsToGroup(Interfaces.IAccount Account)
