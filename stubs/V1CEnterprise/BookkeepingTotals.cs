@@ -95,6 +95,8 @@ namespace V1CEnterprise
             return 1d;
         }
 
+        public double GetSubconto(object index) { return GetSubconto(); }
+
         public object Subconto()
         {
             CatalogData catalog = _base.Catalog(_subcontoKind);

@@ -119,7 +119,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 
 		public bool GetSubconto(int index)
 		{
-			return TypesUtils.DoubleToBool(InvokeMethod("GetSubconto"));
+			return TypesUtils.DoubleToBool(InvokeMethod("GetSubconto", index));
 		}
 
 		public bool GetSubconto(int index, Interfaces.IReference SubcontoValue)
