@@ -1104,9 +1104,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 }
             }
 
-            // ClaimGroup is enumerated without a null check, so a meeting without claim groups
-            // stored as null throws here.
-            foreach (var claimGroup in _dataMeeting.ClaimGroup)
+            foreach (var claimGroup in _dataMeeting.ClaimGroup ?? Enumerable.Empty<ClaimGroup>())
             {
                 try
                 {
@@ -1383,11 +1381,11 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 row.CanVote = member.CanVote;
 
                 row.Address = member.Address?.AddressString;
-                var series = member.Passport.Serial;
-                var number = member.Passport.Number;
-                var issued = member.Passport.GivenBy;
-                var date = member.Passport.GivenDate;
-                var code = member.Passport.GivenCode;
+                var series = member.Passport?.Serial;
+                var number = member.Passport?.Number;
+                var issued = member.Passport?.GivenBy;
+                var date = member.Passport?.GivenDate;
+                var code = member.Passport?.GivenCode;
                 if (!string.IsNullOrEmpty(series) && !string.IsNullOrEmpty(number) && !string.IsNullOrEmpty(issued))
                 {
                     row.PassportData = string.Format("{0} {1} выдан {2}", series, number, issued);
