@@ -648,9 +648,8 @@ namespace OBVEVO.Model.Assembly
                 try
                 {
                     List<AssemblyGroupClaim> listAssemblyGroupClaim = new List<AssemblyGroupClaim>();
-                    // Only registered groups are listed. A null ClaimGroup throws, and that
-                    // exception is wrapped below.
-                    foreach (ClaimGroup claimGroup in _meeting.ClaimGroup)
+                    // Only registered groups are listed. A null ClaimGroup lists none.
+                    foreach (ClaimGroup claimGroup in _meeting.ClaimGroup ?? Enumerable.Empty<ClaimGroup>())
                     {
                         if (claimGroup.IsRegistred) _addAssemblyGroupClaim(ManProcId, claimGroup, listAssemblyGroupClaim);
                     }
@@ -811,7 +810,7 @@ namespace OBVEVO.Model.Assembly
                         exc);
                 }
             }
-            foreach (ClaimGroup creditorGroup in _meeting.ClaimGroup)
+            foreach (ClaimGroup creditorGroup in _meeting.ClaimGroup ?? Enumerable.Empty<ClaimGroup>())
             {
                 try
                 {
@@ -945,11 +944,9 @@ namespace OBVEVO.Model.Assembly
                 assemblyParticipant.VoteUnsecuredPercent = AssemblyParticipantUnsecuredClaimSum > 0 ? assemblyParticipant.ClaimSum / AssemblyParticipantUnsecuredClaimSum : 0;
                 assemblyParticipant.PresentVoteUnsecuredPercent = AssemblyPresentParticipantUnsecuredClaimSum > 0 ? assemblyParticipant.ClaimSum / AssemblyPresentParticipantUnsecuredClaimSum : 0;
                 assemblyParticipant.Address = member.Address?.AddressString ?? string.Empty;
-                // Passport is read without a null check. A null passport throws, and the exception
-                // is wrapped below as a BOException.
-                string pSerial = member.Passport.Serial;
-                string pNumber = member.Passport.Number;
-                string pGivenBy = member.Passport.GivenBy;
+                string pSerial = member.Passport?.Serial;
+                string pNumber = member.Passport?.Number;
+                string pGivenBy = member.Passport?.GivenBy;
                 // Passport text is filled only when serial, number and issuer are all present.
                 // Otherwise it stays empty, so no half-filled line is shown.
                 if (!string.IsNullOrEmpty(pSerial) && !string.IsNullOrEmpty(pNumber) &&
@@ -1017,11 +1014,11 @@ namespace OBVEVO.Model.Assembly
                 assemblyParticipant.Document = member.Document;
                 assemblyParticipant.CanVote = member.CanVote;
                 assemblyParticipant.Address = member.Address?.AddressString;
-                string pSerial = member.Passport.Serial;
-                string pNumber = member.Passport.Number;
-                string pGivenBy = member.Passport.GivenBy;
-                string pGivenDate = member.Passport.GivenDate;
-                string pGivenCode = member.Passport.GivenCode;
+                string pSerial = member.Passport?.Serial;
+                string pNumber = member.Passport?.Number;
+                string pGivenBy = member.Passport?.GivenBy;
+                string pGivenDate = member.Passport?.GivenDate;
+                string pGivenCode = member.Passport?.GivenCode;
                 if (!string.IsNullOrEmpty(pSerial) && !string.IsNullOrEmpty(pNumber) &&
                     !string.IsNullOrEmpty(pGivenBy))
                 {
