@@ -477,10 +477,9 @@ namespace OBVEVO.Model.Assembly
 
             List<AssemblyGroupClaim> assembyClaimGroups = assemblyAdapter.AssemblyGroupClaimList;
 
-            // includeIndex and notIncludeIndex are passed by value. The group rows continue the
-            // numbering, but the not-voting creditors written afterwards restart from the value
-            // held here, so numbers can repeat.
-            AddClaimGroupIntoXml(ref output, xmldom, assemblyAdapter, assembyClaimGroups, participants, includeIndex, notIncludeIndex, естьВопросыДляЗалоговыхКредиторов, ref суммаГолосующихПрисутствующих, ref суммаГолосовОтРеестраГолосующих, ref суммаГолосовПрисутствующих);
+            // includeIndex and notIncludeIndex are passed by reference. The group rows continue the
+            // numbering, and the not-voting creditors written afterwards continue after them.
+            AddClaimGroupIntoXml(ref output, xmldom, assemblyAdapter, assembyClaimGroups, participants, ref includeIndex, ref notIncludeIndex, естьВопросыДляЗалоговыхКредиторов, ref суммаГолосующихПрисутствующих, ref суммаГолосовОтРеестраГолосующих, ref суммаГолосовПрисутствующих);
 
             foreach (AssemblyParticipant participant in participants.Where(i => !i.CanVote).ToList())
             {
@@ -509,7 +508,7 @@ namespace OBVEVO.Model.Assembly
         /// </summary>
         public void AddClaimGroupIntoXml(ref StringBuilder output, XmlDocument xmldom
             , AssemblyAdapter assemblyAdapter, List<AssemblyGroupClaim> assemblyClaimGroups, List<AssemblyParticipant> assemblyParticiapts
-            , int includeIndex, int notIncludeIndex, bool естьВопросыДляЗалоговыхКредиторов
+            , ref int includeIndex, ref int notIncludeIndex, bool естьВопросыДляЗалоговыхКредиторов
             , ref decimal суммаГолосующихПрисутствующих
             , ref decimal суммаГолосовОтРеестраГолосующих
             , ref decimal суммаГолосовПрисутствующих)
@@ -1299,7 +1298,7 @@ namespace OBVEVO.Model.Assembly
                     if (vr.ЗначениеОтвета == "no")
                     {
                         stringBuilder.Append(string.Format(
-                            "<td align='right' valign='top' width='10%'>«ПРОТИВ»</td><td align='right' valign='top' width='5%'>&#151;</td><td align='center' valign='top' width='20%'>{0}", vr.КоличествоГолосов));
+                            "<tr><td align='right' valign='top' width='10%'>«ПРОТИВ»</td><td align='right' valign='top' width='5%'>&#151;</td><td align='center' valign='top' width='20%'>{0}", vr.КоличествоГолосов));
                         if (vr.КоличествоГолосов == "1")
                         {
                             stringBuilder.Append(" голос</td>");
@@ -1319,7 +1318,7 @@ namespace OBVEVO.Model.Assembly
                     if (vr.ЗначениеОтвета == "absent")
                     {
                         stringBuilder.Append(string.Format(
-                            "<td align='right' valign='top' width='10%'>«ВОЗДЕРЖАЛИСЬ»</td><td align='right' valign='top' width='5%'>&#151;</td><td align='center' valign='top' width='20%'>{0}", vr.КоличествоГолосов));
+                            "<tr><td align='right' valign='top' width='10%'>«ВОЗДЕРЖАЛИСЬ»</td><td align='right' valign='top' width='5%'>&#151;</td><td align='center' valign='top' width='20%'>{0}", vr.КоличествоГолосов));
                         if (vr.КоличествоГолосов == "1")
                         {
                             stringBuilder.Append(" голос</td>");
@@ -1396,7 +1395,7 @@ namespace OBVEVO.Model.Assembly
                         stringBuilder.Append(" голосов ");
                     }
                     stringBuilder.Append(string.Format(
-                        "(<b>{0} %</b> {1})", Util.FormatCurrency(decimal.Parse(vr.КоличествоГолосов, CultureInfo.InvariantCulture)/countVoices*100), strPersent));
+                        "(<b>{0} %</b> {1})</td>", Util.FormatCurrency(decimal.Parse(vr.КоличествоГолосов, CultureInfo.InvariantCulture)/countVoices*100), strPersent));
                     stringBuilder.Append("</tr>");
 
                     index++;
@@ -2257,9 +2256,8 @@ namespace OBVEVO.Model.Assembly
                 item.Number = (agendaRow.номерВсписке != "" && agendaRow.номерВсписке != null) ? agendaRow.номерВсписке : index.ToString();
                 item.IdBulletinUser = Guid.Empty;
                 item.BulletinType = agendaRow.типБюллетеня;
-                // IsPresentCalcPercent is filled from the secured-creditors flag, not from the
-                // calculation type.
-                item.IsPresentCalcPercent = agendaRow.учетГолосовЗалогКредиторов;
+                // IsPresentCalcPercent is filled from the calculation type.
+                item.IsPresentCalcPercent = agendaRow.типРасчетаГолосов == "От числа присутствующих на собрании";
 
                 if (isOnlyInAgenda)
                 {
@@ -2654,10 +2652,9 @@ namespace OBVEVO.Model.Assembly
             }
 
             output.AppendFormat("<{0}>", tagName);
-            // The tag text is passed as the format string of AppendFormat, so a literal '{' or '}'
-            // in it throws FormatException. That is why xmlEncode turns braces into character
-            // references. Text passed here without xmlEncode must contain no braces.
-            output.AppendFormat(tagOut);
+            // The tag text is appended as plain text, so a literal '{' or '}' in it is kept as is.
+            // xmlEncode also turns braces into character references.
+            output.Append(tagOut);
             output.AppendFormat("</{0}>\r\n", tagName);
         }
 
