@@ -121,6 +121,10 @@ namespace GARTARO.Data.CS.AuctionRETP.DAO
                         {
                             resarr.Add(ent.DebtorId, ent);
                         }
+                        else if (ent.DebtorPropsEditable && !resarr[ent.DebtorId].DebtorPropsEditable)
+                        {
+                            resarr[ent.DebtorId] = ent;
+                        }
                     }
                 }
             }
