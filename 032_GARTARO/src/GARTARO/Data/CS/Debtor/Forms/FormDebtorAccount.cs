@@ -393,8 +393,8 @@ namespace GARTARO.Data.CS.Debtor.Forms
                     if (accountTransactionExist)
                     {
                         var depositsOfCurrentPurpose = _deptorAccountDS.DeptorAccount
-                            .Where(e => e.deptor_account_id != new Guid(this.DebtorBankAccount.DebtorBankAccountId))
-                            .Where(e => e.account_type == purpose).ToList();
+                            .Where(e => e.RowState != System.Data.DataRowState.Deleted && e.deptor_account_id != new Guid(this.DebtorBankAccount.DebtorBankAccountId))
+                            .Where(e => !e.Isaccount_typeNull() && e.account_type == purpose).ToList();
                         if (depositsOfCurrentPurpose.Count == 0)
                         {
                             Alert.Info(this, $"Нельзя изменить назначение счета, так как в учетной группе {(purpose == 2 ? "для Задатков" : "Залоговый")} зарегистрированы денежные операции.");
