@@ -436,7 +436,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                         // extension, with the chosen printer name as the argument.
                         if (AttachedFileInfo.ImageFileExtensions.Contains(fileInfo.Extension.ToLower()))
                         {
-                            printDialog.Document = new PrintDocument();
+                            printDialog.Document = new PrintDocument { PrinterSettings = printDialog.PrinterSettings };
                             printDialog.Document.PrintPage += OnPrintPage;
                             printDialog.Document.Print();
                             // The handler is detached after printing so a later print does not run
