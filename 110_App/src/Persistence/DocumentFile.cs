@@ -70,7 +70,7 @@ namespace Persistence
                         // argument.
                         if (IsSupportedExtension())
                         {
-                            dialog.Document = new PrintDocument();
+                            dialog.Document = new PrintDocument { PrinterSettings = dialog.PrinterSettings };
                             dialog.Document.PrintPage += PrintPage;
                             dialog.Document.Print();
                             // Print runs synchronously, so unhooking afterwards leaves no handler
