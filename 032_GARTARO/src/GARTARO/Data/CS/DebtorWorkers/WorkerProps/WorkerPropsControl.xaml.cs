@@ -130,17 +130,20 @@ namespace GARTARO.Data.CS.DebtorWorkers.WorkerProps
                     char[] mask = DATE_MASK.ToArray();
                     int istr = 0;
                     int imask = 0;
+                    int skip = DATE_MASK.Length - str.Count();
 
-                    while (istr < str.Count())
+                    while (istr < str.Count() && imask < mask.Length)
                     {
 
-                        // The mask slot at the caret is the one just deleted, so it is left as
+                        // The mask slots from the caret on, as many as were deleted, are left as
                         // "_".
-                        if (imask == prevPosition) imask++;
+                        if (imask == prevPosition) imask += skip;
+                        if (imask >= mask.Length) break;
                         if (mask[imask] == '.' && str[istr] != '.') imask++;
+                        if (imask >= mask.Length) break;
                         if (mask[imask] != '.' && str[istr] == '.') istr++;
 
-                        if (Char.IsDigit(str[istr]))
+                        if (istr < str.Count() && Char.IsDigit(str[istr]))
                             mask[imask] = str[istr];
                         istr++;
                         imask++;
