@@ -26,7 +26,7 @@ namespace App.Exchange
             if (accounts.Account.Count > 0)
             {
                 var transactions = AccountTransactionBO.GetIncomesTransferIsConfirmed(manProcId, accounts.Account[0].account_id).AccountingAll;
-                foreach (var row in transactions.OrderByDescending(x => x.payment_date))
+                foreach (var row in transactions.OrderByDescending(x => x.Ispayment_dateNull() ? (DateTime?)null : x.payment_date))
                 {
                     // Payments after dateReport are skipped. Rows without a payment date are
                     // always kept.
@@ -83,7 +83,7 @@ namespace App.Exchange
                 return incomes.ToArray();
             }
 
-            foreach (var row in dataBuffer.GetIncomesTransferIsConfirmed(account.account_id).OrderByDescending(x => x.payment_date))
+            foreach (var row in dataBuffer.GetIncomesTransferIsConfirmed(account.account_id).OrderByDescending(x => x.Ispayment_dateNull() ? (DateTime?)null : x.payment_date))
             {
                 // Only dated payments after dateReport are skipped. Undated ones are always kept.
                 if (!row.Ispayment_dateNull() && dateReport != null)
