@@ -36,7 +36,7 @@ namespace App.Reports.Income
                 // Confirmed incoming transfers are ordered by payment date, and the output keeps
                 // that order.
                 var transfers = AccountTransactionBO.GetIncomesTransferIsConfirmed(manproc_id,
-                    account.Account[0].account_id).AccountingAll.OrderBy(at => at.payment_date);
+                    account.Account[0].account_id).AccountingAll.OrderBy(at => at.Ispayment_dateNull() ? (DateTime?)null : at.payment_date);
 
                 foreach (var income in transfers)
                 {
@@ -100,7 +100,7 @@ namespace App.Reports.Income
             if (account == null)
                 return result_Поступление_List.ToArray();
 
-            foreach (var income in dataBuffer.GetIncomesTransferIsConfirmed(account.account_id).OrderBy(at => at.payment_date))
+            foreach (var income in dataBuffer.GetIncomesTransferIsConfirmed(account.account_id).OrderBy(at => at.Ispayment_dateNull() ? (DateTime?)null : at.payment_date))
             {
                 if (!income.Ispayment_dateNull() && actionExecutionDate.HasValue)
                 {
