@@ -612,8 +612,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         /// </summary>
         private static string GetAdressJ(DeptorRow debtorRow)
         {
-            var adrStrR = StringUtils.Address(debtorRow.post_index, debtorRow.region1,
-                debtorRow.city, debtorRow.a_address, StringUtils.AddressForm.Full);
+            var adrStrR = StringUtils.Address(debtorRow.Ispost_indexNull() ? null : debtorRow.post_index,
+                debtorRow.Isregion1Null() ? null : debtorRow.region1,
+                debtorRow.IscityNull() ? null : debtorRow.city,
+                debtorRow.Isa_addressNull() ? null : debtorRow.a_address, StringUtils.AddressForm.Full);
             var adrStrF = debtorRow.Isregion2Null() ?
                 "Фактическое место жительства: ______________" :
                 string.Format("Фактическое место жительства: {0}", debtorRow.region2);
@@ -921,10 +923,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 }
             }
 
-            // An account is included when it has no open date, or when a report date is given and
-            // the account was opened on or before it.
+            // An account is included when it has no open date, when no report date is given, or
+            // when the account was opened on or before the report date.
             foreach (var deptAccount in dataSet.DeptorAccount.Where(x => x.Isopen_dateNull() ||
-                   (dateReport != null && x.open_date <= dateReport)))
+                   dateReport == null || x.open_date <= dateReport))
             {
                 // Only the first contact row for the account's bank is used.
                 var contactBank = ContactBO.GetById(deptAccount.account_contact_id).Contact[0];
@@ -1017,7 +1019,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             }
 
             foreach (var deptAccount in dataSet.DeptorAccount.Where(x => x.Isopen_dateNull() ||
-                   (dateReport != null && x.open_date <= dateReport)))
+                   dateReport == null || x.open_date <= dateReport))
             {
                 // The bank contact is taken from the buffer.
                 var contactBank = dataBuffer.ContactDsGetById(deptAccount.account_contact_id);
