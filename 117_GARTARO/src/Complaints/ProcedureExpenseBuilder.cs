@@ -101,6 +101,7 @@ namespace Complaints
                             if (!((row.transaction_type == (Int32)AccountTransactionBO.AccountTransactionType.BalanceHolding) && (row.amount > 0)))
                             {
                                 String categoryName = String.Empty;
+                                String category = row.IscategoryNull() ? String.Empty : row.category;
 
                                 // The category spelled "на ЕФРСБ" is merged into the key spelled
                                 // "в ЕФРСБ", so both spellings add up under one line.
@@ -122,22 +123,22 @@ namespace Complaints
                                 }
                                 else
                                 {
-                                    if (categorySums[row.category] != null)
+                                    if (categorySums[category] != null)
                                     {
-                                        AddToCategory(row.category, Math.Abs(row.amount), categorySums);
+                                        AddToCategory(category, Math.Abs(row.amount), categorySums);
                                     }
                                     else
                                     {
-                                        categorySums.Add(row.category, Math.Abs(row.amount));
+                                        categorySums.Add(category, Math.Abs(row.amount));
                                     }
                                 }
                                 // The merged key is used when one was set, otherwise the row's own
                                 // category.
-                                if (categoryPurposes.ContainsKey(categoryName.Equals(String.Empty) ? row.category : categoryName))
+                                if (categoryPurposes.ContainsKey(categoryName.Equals(String.Empty) ? category : categoryName))
                                 {
-                                    if (row.subcategory != categoryPurposes[categoryName.Equals(String.Empty) ? row.category : categoryName])
+                                    if ((row.IssubcategoryNull() ? String.Empty : row.subcategory) != categoryPurposes[categoryName.Equals(String.Empty) ? category : categoryName])
                                     {
-                                        categoryPurposes[categoryName.Equals(String.Empty) ? row.category : categoryName] = String.Empty;
+                                        categoryPurposes[categoryName.Equals(String.Empty) ? category : categoryName] = String.Empty;
                                     }
                                 }
                                 else
@@ -146,11 +147,11 @@ namespace Complaints
                                     // subcategory starts it as empty.
                                     if (row.IssubcategoryNull())
                                     {
-                                        categoryPurposes.Add(categoryName.Equals(String.Empty) ? row.category : categoryName, String.Empty);
+                                        categoryPurposes.Add(categoryName.Equals(String.Empty) ? category : categoryName, String.Empty);
                                     }
                                     else
                                     {
-                                        categoryPurposes.Add(categoryName.Equals(String.Empty) ? row.category : categoryName, row.subcategory);
+                                        categoryPurposes.Add(categoryName.Equals(String.Empty) ? category : categoryName, row.subcategory);
                                     }
                                 }
                             }
@@ -259,6 +260,7 @@ namespace Complaints
                         if (!((row.transaction_type == (Int32)AccountTransactionBO.AccountTransactionType.BalanceHolding) && (row.amount > 0)))
                         {
                             String categoryName = String.Empty;
+                            String category = row.IscategoryNull() ? String.Empty : row.category;
 
                             // The "на ЕФРСБ" spelling is merged into the "в ЕФРСБ" key so both
                             // spellings count as one category.
@@ -276,33 +278,33 @@ namespace Complaints
                             }
                             else
                             {
-                                if (categorySums[row.category] != null)
+                                if (categorySums[category] != null)
                                 {
-                                    AddToCategory(row.category, Math.Abs(row.amount), categorySums);
+                                    AddToCategory(category, Math.Abs(row.amount), categorySums);
                                 }
                                 else
                                 {
-                                    categorySums.Add(row.category, Math.Abs(row.amount));
+                                    categorySums.Add(category, Math.Abs(row.amount));
                                 }
                             }
                             // A shared purpose is kept only while every row in the category has
                             // the same subcategory; one mismatch blanks it for good.
-                            if (categoryPurposes.ContainsKey(categoryName.Equals(String.Empty) ? row.category : categoryName))
+                            if (categoryPurposes.ContainsKey(categoryName.Equals(String.Empty) ? category : categoryName))
                             {
-                                if (row._subcategory != categoryPurposes[categoryName.Equals(String.Empty) ? row.category : categoryName])
+                                if ((row.Is_subcategoryNull() ? String.Empty : row._subcategory) != categoryPurposes[categoryName.Equals(String.Empty) ? category : categoryName])
                                 {
-                                    categoryPurposes[categoryName.Equals(String.Empty) ? row.category : categoryName] = String.Empty;
+                                    categoryPurposes[categoryName.Equals(String.Empty) ? category : categoryName] = String.Empty;
                                 }
                             }
                             else
                             {
                                 if (row.Is_subcategoryNull())
                                 {
-                                    categoryPurposes.Add(categoryName.Equals(String.Empty) ? row.category : categoryName, String.Empty);
+                                    categoryPurposes.Add(categoryName.Equals(String.Empty) ? category : categoryName, String.Empty);
                                 }
                                 else
                                 {
-                                    categoryPurposes.Add(categoryName.Equals(String.Empty) ? row.category : categoryName, row._subcategory);
+                                    categoryPurposes.Add(categoryName.Equals(String.Empty) ? category : categoryName, row._subcategory);
                                 }
                             }
                         }
