@@ -49,13 +49,13 @@ namespace App.Claims
 
                 // Работники. Раздел: вынесен резолютивной частью судебного акта (если установлена), в противном случае датой введения процедуры.
                 // Уволенные. Раздел: увольнение произошло в пределах срока работы временного управляющего
-                if (row.fired && row.order_date >= periodStart && row.order_date <= periodEnd)
+                if (row.fired && !row.Isorder_dateNull() && row.order_date >= periodStart && row.order_date <= periodEnd)
                 {
                     // A dismissal order dated on either bound of the period still counts, because
                     // both comparisons are inclusive.
                     dismissed.Add(worker);
                 }
-                else if (!(row.fired && row.fired) || !(row.order_date < periodStart))
+                else if (!(row.fired && row.fired) || (!row.Isorder_dateNull() && !(row.order_date < periodStart)))
                 {
                     // Работники. Раздел (на дату, когда составляется отчет). Чтобы не использовать историю изменений карточки работника записи об увольнении очищаются в случае, 
                     // если поле дата приказа задана, но позже проверяемого интервала.
@@ -114,11 +114,11 @@ namespace App.Claims
 
                 // Работники. Раздел: вынесен резолютивной частью судебного акта (если установлена), в противном случае датой введения процедуры.
                 // Уволенные. Раздел: увольнение произошло в пределах срока работы временного управляющего
-                if (row.fired && row.order_date >= periodStart && row.order_date <= periodEnd)
+                if (row.fired && !row.Isorder_dateNull() && row.order_date >= periodStart && row.order_date <= periodEnd)
                 {
                     dismissed.Add(worker);
                 }
-                else if (!(row.fired && row.fired) || !(row.order_date < periodStart))
+                else if (!(row.fired && row.fired) || (!row.Isorder_dateNull() && !(row.order_date < periodStart)))
                 {
                     // Работники. Раздел (на дату, когда составляется отчет). Чтобы не использовать историю изменений карточки работника записи об увольнении очищаются в случае, 
                     // если поле дата приказа задана, но позже проверяемого интервала.
