@@ -181,7 +181,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             if (!drDeptorsDebt.Isdebt_saleNull())
             {
                 var debtSaleData = JsonConvert.DeserializeObject<DebtSaleData>(drDeptorsDebt.debt_sale);
-                if (debtSaleData.IsSold && !string.IsNullOrEmpty(debtSaleData.SoldSum))
+                if (debtSaleData != null && debtSaleData.IsSold && !string.IsNullOrEmpty(debtSaleData.SoldSum))
                 {
                     sold += Convert.ToDouble(debtSaleData.SoldSum);
                 }
