@@ -342,7 +342,7 @@ Public Class AmountDistributionForm
                         If AccountTransactionBO.GetById(crClaimRow.transaction_id, Nothing).AccountTransaction.Count > 0 Then
                             Dim accaountTransacRow = AccountTransactionBO.GetById(crClaimRow.transaction_id, Nothing).AccountTransaction.Item(0)
                             Dim hasManagerCreditorName = claimInfo.Name.Contains(managerName)
-                            If (accaountTransacRow.account_id.Equals(clientAccount.account_id)) Then
+                            If (Not clientAccount Is Nothing AndAlso accaountTransacRow.account_id.Equals(clientAccount.account_id)) Then
                                 If (hasManagerCreditorName) Then
                                     'Добавляем движение
                                     debtorTran.merge_id = Guid.NewGuid()
