@@ -114,7 +114,7 @@ namespace OBVEVO.CaseBook.Report.Xml
             if (accounts.Account.Count > 0)
             {
                 var dataset = AccountTransactionBO.GetIncomesTransferIsConfirmed(manprocId, accounts.Account[0].account_id);
-                foreach (var row in dataset.AccountingAll.OrderBy(x => x.payment_date))
+                foreach (var row in dataset.AccountingAll.OrderBy(x => x.Ispayment_dateNull() ? (DateTime?)null : x.payment_date))
                 {
                     // An empty source is left when there is no category, even if a payer is
                     // present.
@@ -275,14 +275,14 @@ namespace OBVEVO.CaseBook.Report.Xml
                 };
 
                 // Fired inside the period counts as fired. Fired after the period counts as still
-                // working with its order date cleared. Fired before the start is left out
-                // entirely.
-                if (row.fired && (row.order_date >= dateStart && row.order_date <= dateFinish))
+                // working with its order date cleared. Fired before the start, or with no
+                // order date, is left out entirely.
+                if (row.fired && !row.Isorder_dateNull() && (row.order_date >= dateStart && row.order_date <= dateFinish))
                 {
                     listFired.Add(worker);
                 }
                 else if (!row.fired ||
-                        (row.fired && row.order_date >= dateStart))
+                        (row.fired && !row.Isorder_dateNull() && row.order_date >= dateStart))
                 {
                     worker.Дата_приказа_об_увольнении = null;
                     listWorking.Add(worker);
