@@ -58,15 +58,15 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     Дата_приказа_об_увольнении = emo.IsDismissalDateNull() ? null : emo.DismissalDate.ToString("D"),
                 };
 
-                // Dismissals inside the period go to the dismissed list; dismissals before it are
-                // dropped; everyone else, including people dismissed after the period, is listed
-                // as working with no dismissal date.
-                if (emo.IsDismissed && emo.DismissalDate >= reportReadinessSinceDate && emo.DismissalDate <= reportReadinessUntilDate)
+                // Dismissals inside the period go to the dismissed list; dismissals before it or
+                // without a date are dropped; everyone else, including people dismissed after the
+                // period, is listed as working with no dismissal date.
+                if (emo.IsDismissed && !emo.IsDismissalDateNull() && emo.DismissalDate >= reportReadinessSinceDate && emo.DismissalDate <= reportReadinessUntilDate)
                 {
                     dismissedWorkers.Add(worker);
                     continue;
                 }
-                else if (emo.IsDismissed && emo.IsDismissed && (emo.DismissalDate < reportReadinessSinceDate))
+                else if (emo.IsDismissed && emo.IsDismissed && (emo.IsDismissalDateNull() || emo.DismissalDate < reportReadinessSinceDate))
                 {
                     continue;
                 }
