@@ -100,7 +100,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
 
         /// <summary>
         /// Loads the debtor and procedure type from the procedure and collects with no report date,
-        /// so card states are current and only accounts without a creation date are listed. Any
+        /// so card states are current and all accounts are listed. Any
         /// failure is wrapped with a common message, and the original error is kept as the inner
         /// exception.
         /// </summary>
@@ -128,9 +128,12 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
         /// </summary>
         private static string GetFormulationAdressForPhysical(DebtorTable.DebtorRow debtorRow)
         {
-            // The registration address fields are passed to JoinParts without null checks, unlike
-            // the legal-entity branch in Collect.
-            string result = TextUtils.JoinParts(debtorRow.LEGALINDEX, debtorRow.LEGALREGION, debtorRow.LEGALCITY, debtorRow.LEGALADDRESS,
+            // Null registration address fields are passed to JoinParts as null, as in the
+            // legal-entity branch in Collect.
+            string result = TextUtils.JoinParts(debtorRow.IsLEGALINDEXNull() ? null : debtorRow.LEGALINDEX,
+                    debtorRow.IsLEGALREGIONNull() ? null : debtorRow.LEGALREGION,
+                    debtorRow.IsLEGALCITYNull() ? null : debtorRow.LEGALCITY,
+                    debtorRow.IsLEGALADDRESSNull() ? null : debtorRow.LEGALADDRESS,
                     TextUtils.JoinMode.Standard);
             if (string.IsNullOrEmpty(result))
             {
@@ -241,10 +244,9 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             
 
 
-            // Accounts with no creation date are always listed; dated accounts are listed only
-            // when a report date is given and the account was opened on or before it. With
-            // dateReport null, dated accounts are skipped entirely.
-            foreach (var item in Debtormoney.DebtorMoney.Where(x => x.IsCREATEDATENull() || (dateReport != null && x.CREATEDATE <= dateReport)))
+            // Accounts with no creation date are always listed; dated accounts are listed when no
+            // report date is given or the account was opened on or before it.
+            foreach (var item in Debtormoney.DebtorMoney.Where(x => x.IsCREATEDATENull() || dateReport == null || x.CREATEDATE <= dateReport))
             {
                 var debtorBank = AddressRepository.LoadByKey(item.BANKID, null, null).DebtorBank[0];
                 var перемещение = string.Empty;
