@@ -156,7 +156,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             {
                 // Category holds the debt-sale JSON that GetDebtSaleInfo also reads.
                 var saleModel = JsonConvert.DeserializeObject<DebtSaleData>(row.Category);
-                if (saleModel.IsSold && !string.IsNullOrEmpty(saleModel.SoldSum))
+                if (saleModel != null && saleModel.IsSold && !string.IsNullOrEmpty(saleModel.SoldSum))
                 {
                     saleSum += Convert.ToDouble(saleModel.SoldSum);
                 }
