@@ -220,7 +220,7 @@ namespace Reports2
                 // Category holds sale JSON. A Category that is present but not valid JSON throws
                 // here before the description is built.
                 var sale = JsonConvert.DeserializeObject<DebtSaleData>(debt.Category);
-                if (sale.IsSold && !string.IsNullOrEmpty(sale.SoldSum))
+                if (sale != null && sale.IsSold && !string.IsNullOrEmpty(sale.SoldSum))
                 {
                     soldSum += Convert.ToDouble(sale.SoldSum);
                 }
