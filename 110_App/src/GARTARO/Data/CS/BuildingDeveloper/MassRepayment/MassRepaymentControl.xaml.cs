@@ -44,21 +44,33 @@ namespace GARTARO.Data.CS.BuildingDeveloper.MassRepayment
                 if (chars.Count() < App.Resources.StringTable.aOy().Length)
                 {
                     char[] mask = App.Resources.StringTable.aOy().ToArray();
+                    int skip = mask.Length - chars.Count();
 
-                    // sourceIndex walks the typed text and maskIndex walks the mask. The caret
-                    // position is skipped so the deleted character's slot keeps its placeholder.
-                    for (int sourceIndex = 0, maskIndex = 0; sourceIndex < chars.Count(); maskIndex++)
+                    // sourceIndex walks the typed text and maskIndex walks the mask. The slots from
+                    // the caret on, as many as were deleted, are skipped so the deleted characters'
+                    // slots keep their placeholders.
+                    for (int sourceIndex = 0, maskIndex = 0; sourceIndex < chars.Count() && maskIndex < mask.Length; maskIndex++)
                     {
                         // пропуск текущего символа (позиции)
                         if (maskIndex == caretIndex)
                         {
-                            maskIndex += 1;
+                            maskIndex += skip;
+                        }
+
+                        if (maskIndex >= mask.Length)
+                        {
+                            break;
                         }
 
                         // позиция добавляемого символа
                         if (mask[maskIndex] == '.' && chars[sourceIndex] != '.')
                         {
                             maskIndex += 1;
+                        }
+
+                        if (maskIndex >= mask.Length)
+                        {
+                            break;
                         }
 
                         // добавление отсутвующего символа в значение вводимого поля
@@ -68,7 +80,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.MassRepayment
                         }
 
                         // проверка добавляемого символа на цифру
-                        if (char.IsDigit(chars[sourceIndex]))
+                        if (sourceIndex < chars.Count() && char.IsDigit(chars[sourceIndex]))
                         {
                             mask[maskIndex] = chars[sourceIndex];
                         }
