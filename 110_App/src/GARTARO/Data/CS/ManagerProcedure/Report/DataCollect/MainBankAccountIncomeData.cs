@@ -24,7 +24,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
 
             if (baRow.Accounts.Count > 0)
             {
-                var rows = AccountRepository2.LoadRowsForOwner(manProcId, baRow.Accounts[0].Id).Entries.OrderBy(x => x.UpdatedAt);
+                var rows = AccountRepository2.LoadRowsForOwner(manProcId, baRow.Accounts[0].Id).Entries.OrderBy(x => x.IsUpdatedAtNull() ? (DateTime?)null : x.UpdatedAt);
                 foreach (var row in rows)
                 {
                     // Entries dated after the report date are skipped; undated entries and a null
