@@ -370,7 +370,7 @@ namespace Reports
                             JavaScriptSerializer jav = new JavaScriptSerializer();
                             DebtSaleData saleData = jav.Deserialize<DebtSaleData>(current2.Category);
 
-                            if (saleData.IsSold && !string.IsNullOrEmpty(saleData.SoldSum))
+                            if (saleData != null && saleData.IsSold && !string.IsNullOrEmpty(saleData.SoldSum))
                             {
                                 num11 += Convert.ToDouble(saleData.SoldSum);
                             }
