@@ -75,11 +75,13 @@ Public Class MainWindowTests
         Dim window As New Thread(Sub()
                                      TaskScheduler.Instance.OnTasksTick(Nothing, EventArgs.Empty)
                                      ' A worker may add a task while the list is read (NewsPoller's ScheduleCheckTasks): then read it again.
+                                     ' The read throws, or, when the add grows the list, may meet the new place still empty.
                                      Do
                                          Try
                                              TaskScheduler.Instance.WaitUntilIdle()
                                              Exit Do
                                          Catch ex As InvalidOperationException
+                                         Catch ex As NullReferenceException
                                          End Try
                                      Loop
                                  End Sub) With {.IsBackground = True}
