@@ -14,8 +14,10 @@ Namespace BO
             Return result
         End Function
 
-        Public Shared Function GetById(ByVal actionId As Guid) As ActionDS
-            Return Read(Nothing, "A.action_id = @p0", actionId)
+        Public Shared Function GetById(ByVal actionId As Guid, Optional ByVal connection As IDbConnection = Nothing) As ActionDS
+            Dim result As New ActionDS()
+            Call New ActionTableAdapter() With {.Connection = connection}.FillWhere2(result.Action, "A.action_id = @p0", actionId)
+            Return result
         End Function
 
         ''' <summary>The actions of a procedure type, by priority.</summary>

@@ -462,8 +462,8 @@ Namespace BO
 #Region "Procedure types"
 
         ''' <summary>The system procedure type a type stands for: its parent, or the type itself.</summary>
-        Public Shared Function DefineParentId(ByVal procedureId As Guid) As Guid
-            Dim parent As Object = Adapter(Nothing).GetProcedureTypeParentId(procedureId)
+        Public Shared Function DefineParentId(ByVal procedureId As Guid, Optional ByVal connection As IDbConnection = Nothing) As Guid
+            Dim parent As Object = Adapter(Nothing, connection).GetProcedureTypeParentId(procedureId)
             Return If(parent Is Nothing, procedureId, DirectCast(parent, Guid))
         End Function
 

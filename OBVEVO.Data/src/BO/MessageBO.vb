@@ -71,8 +71,8 @@ Namespace BO
             Return If(row Is Nothing OrElse row.IsnameNull(), String.Empty, row.name)
         End Function
 
-        Private Shared Function OfTypes(ByVal procedure As ManagerProcedureDS.ManagerProcedureRow, ParamArray types As DBCommon.ManagerProcedureType()) As Boolean
-            Dim systemType As Guid = ManagerProcedureBO.DefineParentId(procedure.procedure_id)
+        Private Shared Function OfTypes(ByVal procedure As ManagerProcedureDS.ManagerProcedureRow, ByVal connection As IDbConnection, ParamArray types As DBCommon.ManagerProcedureType()) As Boolean
+            Dim systemType As Guid = ManagerProcedureBO.DefineParentId(procedure.procedure_id, connection)
             Return types.Any(Function(t) DBCommon.GetGuid(t) = systemType)
         End Function
 
@@ -96,7 +96,7 @@ Namespace BO
                 For Each status As ActionStatusDS.ActionStatusRow In ActionStatusBO.GetByProcedure(procedure.manproc_id, connection).ActionStatus
                     If status.Isplanned_dateNull() OrElse (Not status.Isdone_actionNull() AndAlso status.done_action) Then Continue For
                     If status.planned_date.Date < d OrElse status.planned_date.Date > d.AddDays(days) Then Continue For
-                    Dim action As ActionDS.ActionRow = ActionBO.GetById(status.action_id).Action.FirstOrDefault()
+                    Dim action As ActionDS.ActionRow = ActionBO.GetById(status.action_id, connection).Action.FirstOrDefault()
                     Add(connection, userId, DBCommon.MessageObjectType.ActionDocument, status.action_id,
                         String.Format("Мероприятие «{0}» до {1:dd.MM.yyyy}", If(action Is Nothing OrElse action.IsnameNull(), "", action.name), status.planned_date), perDay)
                 Next
@@ -120,7 +120,7 @@ Namespace BO
         Private Shared Sub CheckReports(ByVal procedures As ManagerProcedureDS, ByVal debtors As DeptorDS, ByVal userId As Guid, ByVal connection As IDbConnection, ByVal day As Date,
                                         ByVal title As String, ParamArray types As DBCommon.ManagerProcedureType())
             Dim d As Date = Today(day)
-            For Each procedure As ManagerProcedureDS.ManagerProcedureRow In procedures.ManagerProcedure.Where(Function(p) OfTypes(p, types))
+            For Each procedure As ManagerProcedureDS.ManagerProcedureRow In procedures.ManagerProcedure.Where(Function(p) OfTypes(p, connection, types))
                 If procedure.Isprocedure_startNull() Then Continue For
                 Dim due As Date = procedure.procedure_start.Date
                 While due < d
@@ -179,7 +179,7 @@ Namespace BO
 
         ''' <summary>A citizen's sale of property without a held creditors' meeting gets the reminder of its first meeting; a held one takes it away.</summary>
         Public Shared Sub CheckFirstMeetingForRi(ByVal procedure As ManagerProcedureDS.ManagerProcedureRow, ByVal debtor As DeptorDS.DeptorRow, ByVal userId As Guid, ByVal connection As IDbConnection)
-            If Not OfTypes(procedure, DBCommon.ManagerProcedureType.PropertyRealization) Then Return
+            If Not OfTypes(procedure, connection, DBCommon.ManagerProcedureType.PropertyRealization) Then Return
             Dim held As Boolean = AssemblyBO.GetFirstDoneOrIncompleteAssembly(procedure.manproc_id, AssemblyType.Creditors, connection).Assembly.Count > 0
             If held Then
                 Adapter(connection).Run("DELETE FROM Messages WHERE user_id = @p0 AND object_type = @p1 AND object_id = @p2", userId, CInt(DBCommon.MessageObjectType.AssemblyNotify), procedure.manproc_id)
