@@ -164,13 +164,15 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
         public void btnGenerateDogovor_Click(object sender, EventArgs e)
         {
             // The document type depends on whether the debtor is a physical person. The lookup
-            // result is indexed at 0, so at least one action document of that type must exist for
-            // the procedure.
+            // result is indexed at 0, so nothing is opened when no action document of that type
+            // exists for the procedure.
             Guid dgObjectsDocumentTypeId = new Guid("{000027E1-0000-0000-0000-000000000000}");
             if (isFizPerson)
                 dgObjectsDocumentTypeId = new Guid("{000028C2-0000-0000-0000-000000000000}");
 
             var activeAD = ActionDocumentBO.GetByDocumentAndProcedure(procedureId, dgObjectsDocumentTypeId);
+            if (activeAD == null || activeAD.ActionDocument.Count == 0)
+                return;
             _debtorDebtBridge.OpenDocumentForm(dgObjectsDocumentTypeId, activeAD.ActionDocument[0].action_id, manProcId, this, debitorDebtId);
         }
 
