@@ -648,15 +648,16 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             {
                 // A cancelled worker delivers nothing. This also covers a cancel requested after
                 // DoWork finished.
-                if (!(workerEventsArgs.Cancelled || bw.CancellationPending))
+                var worker = (BackgroundWorker)sender;
+                if (!(workerEventsArgs.Cancelled || worker.CancellationPending || (bw != null && bw.CancellationPending)))
                 {
                     var o = (AnalyseCallbackArgs)workerEventsArgs.Result;
                     handlerGetDataDelegate.Invoke(o.CallbackId, o.Data);
 
                     // Unsubscribes after delivering, so the handler does not run again for this
                     // worker.
-                    if (bw != null)
-                        bw.RunWorkerCompleted -= bw_RunWorkerCompleted;
+                    if (worker != null)
+                        worker.RunWorkerCompleted -= bw_RunWorkerCompleted;
                 }
 
             }
@@ -1115,10 +1116,11 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 
             DeptorsDebtDS forRecord = DeptorDebtsBO.GetByID(new Guid(values["id"].ToString()), null);
             DeptorsDebtDS.DeptorsDebtRow selected_row = forRecord.DeptorsDebt[0];
-            selected_row.ID = (Guid)values["id"];
+            selected_row.ID = new Guid(values["id"].ToString());
             selected_row.Summ = Convert.ToDouble(values_debt["sum"]);
 
             selected_row.DebtDate = Convert.ToDateTime(values_debt["date"]);
+            Update(forRecord, selected_row);
         }
 
         /// <summary>
