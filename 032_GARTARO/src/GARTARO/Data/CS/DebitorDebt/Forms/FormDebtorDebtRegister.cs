@@ -685,7 +685,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
         {
             // The request is sent only when the debtor has an OGRN, the support license is active
             // and the analytics subscription exists. In every other case it is silently skipped.
-            if (debitorAnalyticsData.Debtor == null || string.IsNullOrEmpty(debitorAnalyticsData.Debtor.Ogrn))
+            if (debitorAnalyticsData == null || debitorAnalyticsData.Debtor == null || string.IsNullOrEmpty(debitorAnalyticsData.Debtor.Ogrn))
             {
                 return;
             }
