@@ -63,16 +63,17 @@ namespace GARTARO.Data.CS.DebtorWorkers.DAO
         }
 
         /// <summary>
-        /// When no transaction is passed, one is begun on the connection. In both cases it is
-        /// committed after all commands and rolled back on any error. Each registered method fills
+        /// When no transaction is passed, one is begun on the connection, committed after all
+        /// commands and rolled back on any error; a passed transaction is left to the caller. Each registered method fills
         /// one command, and each command is executed once. With an empty method list, only the
-        /// commit happens.
+        /// commit of a transaction begun here happens.
         /// </summary>
         protected void GenerateCommand(IDbTransaction tr, T obj, List<Action<T, IDbCommand>> methods, string exMessage)
         {
+            var ownsTr = tr == null;
             try
             {
-                if (tr == null)
+                if (ownsTr)
                 {
                     tr = _conn.BeginTransaction();
                 }
@@ -87,11 +88,11 @@ namespace GARTARO.Data.CS.DebtorWorkers.DAO
                     }
                 });
 
-                tr.Commit();
+                if (ownsTr) tr.Commit();
             }
             catch(Exception ex)
             {
-                tr?.Rollback();
+                if (ownsTr) tr?.Rollback();
 
                 throw new DAOException(exMessage, ex);
             }
@@ -102,9 +103,10 @@ namespace GARTARO.Data.CS.DebtorWorkers.DAO
         /// </summary>
         protected void GenerateCommand(IDbTransaction tr, Guid id, List<Action<Guid, IDbCommand>> methods, string exMessage)
         {
+            var ownsTr = tr == null;
             try
             {
-                if (tr == null)
+                if (ownsTr)
                 {
                     tr = _conn.BeginTransaction();
                 }
@@ -119,11 +121,11 @@ namespace GARTARO.Data.CS.DebtorWorkers.DAO
                     }
                 });
 
-                tr.Commit();
+                if (ownsTr) tr.Commit();
             }
             catch (Exception ex)
             {
-                tr?.Rollback();
+                if (ownsTr) tr?.Rollback();
 
                 throw new DAOException(exMessage, ex);
             }
