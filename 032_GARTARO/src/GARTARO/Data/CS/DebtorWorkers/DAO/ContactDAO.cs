@@ -76,7 +76,7 @@ namespace GARTARO.Data.CS.DebtorWorkers.DAO
 
         protected void DeleteContact(Guid contact_id, IDbCommand cmd)
         {
-            var query = "DELETE * FROM Contact WHERE contact_id=@contact_id";
+            var query = "DELETE FROM Contact WHERE contact_id=@contact_id";
 
             cmd.CommandText = query;
             cmd.Parameters.Add(CreateParameter(cmd, "@contact_id", DbType.Guid, contact_id));
