@@ -34,8 +34,8 @@ namespace GARTARO.Data.CS.DebtorWorkers.DAO
         /// </summary>
         protected void ReadPersonData(T person, IDataReader reader)
         {
-            // If any cast or parse throws, the rest of this method is skipped. Fields already
-            // assigned keep their values.
+            // If any cast or parse throws, the rest of this method is skipped and the exception
+            // reaches the caller. Fields already assigned keep their values.
             try
             {
                 person.INN = GetByColumn("inn", reader) as string;
@@ -103,6 +103,7 @@ namespace GARTARO.Data.CS.DebtorWorkers.DAO
             }
             catch
             {
+                throw;
             }
         }
         #endregion
