@@ -83,13 +83,16 @@ namespace GARTARO.Data.CS.DebtorWorkers.Forms.Controls
         }
 
         /// <summary>
-        /// Text does not yet contain the typed characters at this point, so they are appended:
-        /// "Ива" plus "н" searches for "Иван". The input is not marked handled, so it still reaches
-        /// the text box.
+        /// Text does not yet contain the typed characters at this point, so they are inserted at the
+        /// caret in place of any selection: "Ива" plus "н" searches for "Иван". The input is not
+        /// marked handled, so it still reaches the text box.
         /// </summary>
         protected override void OnPreviewTextInput(TextCompositionEventArgs e)
         {
-            string searchtext = this.Text + e.Text;
+            TextBox box = _searchBox;
+            string searchtext = box != null
+                ? box.Text.Remove(box.SelectionStart, box.SelectionLength).Insert(box.SelectionStart, e.Text)
+                : this.Text + e.Text;
 
             this.IsDropDownOpen = true;
 
