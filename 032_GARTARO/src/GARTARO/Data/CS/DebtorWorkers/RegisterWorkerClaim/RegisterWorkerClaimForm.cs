@@ -42,6 +42,7 @@ namespace GARTARO.Data.CS.DebtorWorkers.RegisterWorkerClaim
                 false, DataSourceUpdateMode.OnPropertyChanged);
             registryClaimBinding.ControlUpdateMode = ControlUpdateMode.Never;
             rbRegistryClaim.DataBindings.Add(registryClaimBinding);
+            registryClaimBinding.WriteValue();
 
             // One-way: Continue follows CanContinue, which starts false.
             btnContinue.DataBindings.Add("Enabled", ViewModel, "CanContinue", false,
