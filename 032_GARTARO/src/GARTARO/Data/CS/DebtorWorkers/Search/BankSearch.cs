@@ -16,14 +16,16 @@ namespace GARTARO.Data.CS.DebtorWorkers.Search
         private const int MAX_RESULTS = 50;
 
         /// <summary>
-        /// Captured on the constructing thread, so the search should be created on the UI thread
-        /// that owns the target collection.
+        /// Captured on the constructing thread unless a dispatcher is passed, so the search should be
+        /// created on the UI thread that owns the target collection or be given its dispatcher.
         /// </summary>
         private Dispatcher _dispatcher = System.Windows.Threading.Dispatcher.CurrentDispatcher;
         
         public BankSearch(IEnumerable<ISearcher> searchers, ICollection<object> collection, Dispatcher dispatcher = null) : base(searchers)
         {
             this.targetCollection = collection;
+            if (dispatcher != null)
+                this._dispatcher = dispatcher;
         }
 
         protected override void OnFind(int revision, Object result)
