@@ -495,8 +495,8 @@ namespace GARTARO.Data.CS.DebtorWorkers.WorkerProps
 
         public static WorkerPropsViewModel CreateByWorker(Worker worker, bool supportIsActive)
         {
-            // Uses the passed worker object as the model. Only non-structured bank details are
-            // copied into the view model, and IsStructed keeps its default of false here.
+            // Uses the passed worker object as the model. The worker's bank details are copied into
+            // the view model, and IsStructed is set only for structured details.
             var viewModel = new WorkerPropsViewModel()
             {
                 _debtorId = worker.DebtorId,
@@ -508,6 +508,11 @@ namespace GARTARO.Data.CS.DebtorWorkers.WorkerProps
             if (worker.BankDetails is NonStructedBankDetails)
             {
                 viewModel.NonStructedBankDetails = worker.BankDetails as NonStructedBankDetails;
+            }
+            else if (worker.BankDetails is StructedBankDetails)
+            {
+                viewModel.IsStructed = true;
+                viewModel.StructedBankDetails = worker.BankDetails as StructedBankDetails;
             }
             return viewModel;
         }
