@@ -103,7 +103,9 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
                 // never the cause of a failed save.
                 wb.SaveAs(res, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Excel.XlSaveAsAccessMode.xlExclusive, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
                 wb.Close(Type.Missing, Type.Missing, Type.Missing);
+                wb = null;
                 excelApp.Quit();
+                excelApp = null;
 
                 SetProgress("Открываем документ", 100);
                 Process.Start(res);
@@ -137,7 +139,17 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
             finally
             {
                 ws = null;
+                if (wb != null)
+                {
+                    try { wb.Close(false, Type.Missing, Type.Missing); }
+                    catch (System.Runtime.InteropServices.COMException) { }
+                }
                 wb = null;
+                if (excelApp != null)
+                {
+                    try { excelApp.Quit(); }
+                    catch (System.Runtime.InteropServices.COMException) { }
+                }
                 excelApp = null;
             }
         }
