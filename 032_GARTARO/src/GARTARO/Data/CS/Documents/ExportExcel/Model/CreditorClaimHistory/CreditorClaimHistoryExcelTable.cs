@@ -248,8 +248,8 @@ namespace GARTARO.Data.CS.Documents.ExportExcel.Model.CreditorClaimHistory
                                 CreditorClaimHistoryExcelRow subRow = new CreditorClaimHistoryExcelRow
                                 {
                                     CreditorName = $"(сокредитор) {GetContactName(contactRow)}",
-                                    INN = string.IsNullOrEmpty(contactRow.inn) ? "Не хватает данных" : contactRow.inn,
-                                    OGRN = string.IsNullOrEmpty(contactRow.ogrn) ? "Не хватает данных" : contactRow.ogrn,
+                                    INN = string.IsNullOrEmpty(contactRow?.inn) ? "Не хватает данных" : contactRow.inn,
+                                    OGRN = string.IsNullOrEmpty(contactRow?.ogrn) ? "Не хватает данных" : contactRow.ogrn,
                                     BankAccountDetails = GetBankAccountDetails(contactRow)
                                 };
                                 row.ClaimGropList.Add(subRow);
@@ -269,8 +269,8 @@ namespace GARTARO.Data.CS.Documents.ExportExcel.Model.CreditorClaimHistory
                     {
                         ClaimQueue = CreditorClaimHistoryExcelRow.GetQueueValue(histRow.ClaimQueue, histRow.ClaimPart, histRow.IsBuilder),
                         CreditorName = GetContactName(contactRow),                                                            //В выгрузке нужно использовать шортнейм!
-                        INN = string.IsNullOrEmpty(contactRow.inn) ? "Не хватает данных" : contactRow.inn,
-                        OGRN = string.IsNullOrEmpty(contactRow.ogrn) ? "Не хватает данных" : contactRow.ogrn,
+                        INN = string.IsNullOrEmpty(contactRow?.inn) ? "Не хватает данных" : contactRow.inn,
+                        OGRN = string.IsNullOrEmpty(contactRow?.ogrn) ? "Не хватает данных" : contactRow.ogrn,
                         BankAccountDetails = GetBankAccountDetails(contactRow),
                         ClaimSum = histRow.ClaimSum
                     };
