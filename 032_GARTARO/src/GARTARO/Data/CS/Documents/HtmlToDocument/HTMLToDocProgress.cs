@@ -90,7 +90,7 @@ namespace GARTARO.Data.CS.Documents.HtmlToDocument
                     // plain bools.
                     if (!_isCancelled & saveInFM) // если не нажали алт + F4 и нужно сохранить в ФМ
                     { 
-                        foreach (var path in resultHtmlPaths)
+                        foreach (var path in resultDocPathsFromHtml)
                         {
                             // A new storage path is requested for each file, so several pages give
                             // several stored files.
