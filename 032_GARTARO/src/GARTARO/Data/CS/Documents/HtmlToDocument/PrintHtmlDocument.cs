@@ -61,9 +61,8 @@ namespace GARTARO.Data.CS.Documents.HtmlToDocument
         /// </summary>
         protected virtual void ReplaceImgTag(string imageName, string imagePath, ref string content, System.Drawing.Size propSize, int id)
         {
-            // Matches from the img tag with this data-src up to the last /> in the content. The
-            // greedy .* can therefore also swallow markup that follows the tag.
-            var imgInsertMatchPattern = new Regex($"(?=<img data-src='{imageName}').*(?<=/>)");
+            // Matches from the img tag with this data-src up to the first /> that follows it.
+            var imgInsertMatchPattern = new Regex($"(?=<img data-src='{imageName}').*?(?<=/>)");
             if (imgInsertMatchPattern.IsMatch(content))
             {
                 var imgTagReplace = $"<br/>{InsertImage(imagePath, propSize.Width, propSize.Height, id.ToString())}";
