@@ -162,7 +162,9 @@ namespace GARTARO.Data.CS.EFRSB.Forms
 			// The script passes a JSON array of selected claims. The procedure id is taken from
 			// the first element only.
 			this.SelectedCreditorClaims =  Newtonsoft.Json.JsonConvert.DeserializeObject<List<CreditorSelectForEfrsbInfo>>(json);
-			this.SelectedManagerProcedureId = this.SelectedCreditorClaims.FirstOrDefault().ManagerProcedureId;
+			var firstClaim = this.SelectedCreditorClaims != null ? this.SelectedCreditorClaims.FirstOrDefault() : null;
+			if (firstClaim != null)
+				this.SelectedManagerProcedureId = firstClaim.ManagerProcedureId;
 
 			this.DialogResult = DialogResult.OK;
 			this.Close();
@@ -206,7 +208,7 @@ namespace GARTARO.Data.CS.EFRSB.Forms
 		/// </summary>
 		private void ReportFuture(System.Threading.Tasks.Task<string> f)
 		{
-			this.ReportFuture(f, f.Result);
+			this.ReportFuture(f, (f.IsCanceled || f.IsFaulted) ? string.Empty : f.Result);
 		}
 
 		/// <summary>
