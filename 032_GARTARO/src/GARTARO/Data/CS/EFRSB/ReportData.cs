@@ -409,12 +409,12 @@ namespace GARTARO.Data.CS.EFRSB
                 // defaults.
                 if (!claim.IsstatusNull() && claim.status == 1)//Статус Залоговый кредитор
                 {
-                    List<CreditorClaimHistoryRow> histories = registryHistory.CreditorClaimHistory.Where(model => model.claim_id == claim.claim_id).ToList();
+                    List<CreditorClaimHistoryRow> histories = registryHistory.CreditorClaimHistory.Where(model => model.Isnext_idNull() && model.claim_id == claim.claim_id).ToList();
                     if (histories.Count > 0)
                     {
                         info.Queue = claim.Is_queueNull() ? 0 : claim._queue;
                         info.Part = claim.Is_partNull() ? 0 : claim._part;
-                        info.ClaimSum = info.PaidSum = histories.Sum(model => model.sum_paid);
+                        info.ClaimSum = info.PaidSum = histories.Sum(model => model.Issum_paidNull() ? 0 : model.sum_paid);
                     }
                     results.Add(info);
                     continue;
