@@ -335,19 +335,23 @@ namespace GARTARO.Data.CS.EFRSB
 				JsonSerializer serializer)
 			{
 				// A JSON null or a missing token gives a null string here. TryParseExact then
-				// fails, and null is returned.
+				// fails, and null is returned, or DateTime.MinValue for a non-nullable target.
 				string str = reader.Value?.ToString();
 				DateTime date = DateTime.MinValue;
 
 				// Only the exact day.month.year form with two-digit day and month is accepted. For
 				// example, "05.03.2021" reads as 5 March 2021, while "5.3.2021" or "2021-03-05"
-				// return null.
+				// are not read as dates.
 				if (DateTime.TryParseExact(str, "dd.MM.yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, out date))
 				{
 					// Any time part is dropped, so only the calendar date is kept.
 					return date.Date;
 				}
 
+				if (objectType == typeof(DateTime))
+				{
+					return DateTime.MinValue;
+				}
 				return null;
 			}
 
