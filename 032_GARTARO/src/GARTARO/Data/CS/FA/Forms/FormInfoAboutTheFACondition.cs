@@ -94,9 +94,11 @@ namespace GARTARO.Data.CS.FA.Forms
 
             // Detaches the handlers and drops the worker so nothing holds the form after the
             // request ends.
-            _bwGetBookValueProperty.DoWork -= _bwGetBookValueProperty_DoWork;
-            _bwGetBookValueProperty.RunWorkerCompleted -= _bwGetBookValueProperty_RunWorkerCompleted;
-            _bwGetBookValueProperty = null;
+            var worker = (BackgroundWorker)sender;
+            worker.DoWork -= _bwGetBookValueProperty_DoWork;
+            worker.RunWorkerCompleted -= _bwGetBookValueProperty_RunWorkerCompleted;
+            if (_bwGetBookValueProperty == worker)
+                _bwGetBookValueProperty = null;
         }
 
         private void _bwGetBookValueProperty_DoWork(object sender, DoWorkEventArgs e)
@@ -235,6 +237,7 @@ namespace GARTARO.Data.CS.FA.Forms
             this.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent;
             this.Text = "Сведения о проведении анализа финансового состояния должника";
             this.Load += new System.EventHandler(this.FormInfoAboutTheFACondition_Load);
+            this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.FormInfoAboutTheFACondition_FormClosing);
             this.ResumeLayout(false);
         }
 
