@@ -75,10 +75,21 @@ namespace GARTARO.Data.CS.FedresursMessages.FormsElrolorMessageProperties
                 // The download runs on a thread-pool thread while the DoEvents loop keeps the
                 // window repainting. The reload starts only after the download completes, so the
                 // grid picks up the newly stored notices.
-                var downloadResult = new AsyncCallback(DownloadMessages).BeginInvoke(null, null, null);
+                var download = new AsyncCallback(DownloadMessages);
+                var downloadResult = download.BeginInvoke(null, null, null);
                 while (!downloadResult.IsCompleted)
                 {
                     Application.DoEvents();
+                }
+                try
+                {
+                    download.EndInvoke(downloadResult);
+                }
+                catch (Exception exDownload)
+                {
+                    Cursor = Cursors.Arrow;
+                    Alert.Error(this, exDownload.Message, exDownload);
+                    return;
                 }
                 var updateResult = new AsyncCallback(LoadMessages).BeginInvoke(null, null, null);
                 while (!updateResult.IsCompleted)
