@@ -246,7 +246,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
                 ClaimInfo connectedOutcome = operationFormModel.LoadMatchingClaims().FirstOrDefault(x => x.ClaimId == operation.CurClaimId);
                 operation.ConnectedSumInDB = connectedOutcome.Sum;
             }
-            else
+            else if (operation.SelectedAction != OperationActions.Confirmed || operation.ConnectedOutcomeId == Guid.Empty)
             {
                 operation.ConnectedSumInDB = null;
             }
