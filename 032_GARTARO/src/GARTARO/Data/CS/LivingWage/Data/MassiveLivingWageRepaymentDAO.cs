@@ -43,6 +43,8 @@ namespace GARTARO.Data.CS.LivingWage.Data {
         }
         private string _lastQuery;
         private Guid? _lastManagerId;
+        private DateTime? _lastDateStart;
+        private DateTime? _lastDateEnd;
         /// <summary>
         /// Holds the filtered result between page requests; the key is the debtor id, so a debtor
         /// with several matching procedures appears once.
@@ -176,7 +178,7 @@ namespace GARTARO.Data.CS.LivingWage.Data {
         {
             // The list is rebuilt when the filter changes or the cache is empty, so an empty
             // result is queried again on every call.
-            if (_lastQuery != query || _lastManagerId != managerId || _dictDebtors.Count == 0)
+            if (_lastQuery != query || _lastManagerId != managerId || _lastDateStart != dateStart || _lastDateEnd != dateEnd || _dictDebtors.Count == 0)
             {
                 _dictDebtors.Clear();
 
@@ -184,6 +186,8 @@ namespace GARTARO.Data.CS.LivingWage.Data {
 
                 _lastQuery = query;
                 _lastManagerId = managerId;
+                _lastDateStart = dateStart;
+                _lastDateEnd = dateEnd;
             }
             DeptorDS deptors = new DeptorDS();
             // Pages are numbered from 1. Paging relies on the dictionary enumeration order, which
@@ -200,7 +204,7 @@ namespace GARTARO.Data.CS.LivingWage.Data {
         }
         public int GetResultCount(string query, Guid? managerId, DateTime? dateStart, DateTime? dateEnd)
         {
-            if (_lastQuery != query || _lastManagerId != managerId || _dictDebtors.Count == 0)
+            if (_lastQuery != query || _lastManagerId != managerId || _lastDateStart != dateStart || _lastDateEnd != dateEnd || _dictDebtors.Count == 0)
             {
                 _dictDebtors.Clear();
 
@@ -208,6 +212,8 @@ namespace GARTARO.Data.CS.LivingWage.Data {
 
                 _lastQuery = query;
                 _lastManagerId = managerId;
+                _lastDateStart = dateStart;
+                _lastDateEnd = dateEnd;
             }
 
             return _dictDebtors.Count;
