@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Linq;
+using System.Globalization;
 using System.Windows.Forms;
 using GARTARO.Data.CS.LivingWage.Model;
 using Newtonsoft.Json;
@@ -168,13 +169,13 @@ namespace GARTARO.Data.CS.LivingWage.Forms {
                         isfaledGetCalculation = true;
                     }
                     if(deserializeData.ContainsKey("employable_sum") && deserializeData["employable_sum"] != null) {
-                        sumForEmploable = Convert.ToDouble(deserializeData["employable_sum"].ToString().Replace(".", ",")); 
+                        sumForEmploable = Convert.ToDouble(deserializeData["employable_sum"], CultureInfo.InvariantCulture); 
                     }
                     if(deserializeData.ContainsKey("pensioner_sum") && deserializeData["pensioner_sum"] != null) {
-                        sumForPensioner = Convert.ToDouble(deserializeData["pensioner_sum"].ToString().Replace(".", ","));
+                        sumForPensioner = Convert.ToDouble(deserializeData["pensioner_sum"], CultureInfo.InvariantCulture);
                     }
                     if(deserializeData.ContainsKey("infant_sum") && deserializeData["infant_sum"] != null) {
-                        sumForKids = Convert.ToDouble(deserializeData["infant_sum"].ToString().Replace(".", ","));
+                        sumForKids = Convert.ToDouble(deserializeData["infant_sum"], CultureInfo.InvariantCulture);
                     }
                     if(deserializeData.ContainsKey("reglament") && deserializeData["reglament"] != null) {
                         // Each document entry is appended without a separator. For example,
@@ -209,9 +210,9 @@ namespace GARTARO.Data.CS.LivingWage.Forms {
             
             // Unlike the lookup region above, this shows the raw stored name even if the helper
             // would not recognise it.
-            string regionDeptor = _debtorRow.region1;
+            string regionDeptor = _debtorRow.Isregion1Null() ? string.Empty : _debtorRow.region1;
             if(_debtorRow.use_fact_region_for_living_wage) {
-                regionDeptor = _debtorRow.region2;
+                regionDeptor = _debtorRow.Isregion2Null() ? string.Empty : _debtorRow.region2;
             }
 
             // With no dependents the summary stays "0" and all three counts stay 0.
@@ -430,13 +431,13 @@ namespace GARTARO.Data.CS.LivingWage.Forms {
                     if(livingWageData != "" && livingWageData != null) {
                         var deserializeData = _json.Deserialize<Dictionary <string, object>>(livingWageData);
                         if(deserializeData.ContainsKey("employable_sum") && deserializeData["employable_sum"] != null) {
-                            sumForEmploable = Convert.ToDouble(deserializeData["employable_sum"].ToString().Replace(".", ",")); 
+                            sumForEmploable = Convert.ToDouble(deserializeData["employable_sum"], CultureInfo.InvariantCulture); 
                         }
                         if(deserializeData.ContainsKey("pensioner_sum") && deserializeData["pensioner_sum"] != null) {
-                            sumForPensioner = Convert.ToDouble(deserializeData["pensioner_sum"].ToString().Replace(".", ","));
+                            sumForPensioner = Convert.ToDouble(deserializeData["pensioner_sum"], CultureInfo.InvariantCulture);
                         }
                         if(deserializeData.ContainsKey("infant_sum") && deserializeData["infant_sum"] != null) {
-                            sumForKids = Convert.ToDouble(deserializeData["infant_sum"].ToString().Replace(".", ","));
+                            sumForKids = Convert.ToDouble(deserializeData["infant_sum"], CultureInfo.InvariantCulture);
                         }
 
                         if(deserializeData.ContainsKey("reglament") && deserializeData["reglament"] != null) {
