@@ -156,19 +156,18 @@ namespace GARTARO.Data.CS.LivingWage.Forms
                     {
                         if (!string.IsNullOrEmpty(slb.infant_sum))
                         {
-                            // The sums are stored as text with a dot, and Convert.ToDecimal uses
-                            // the current culture. Swapping the dot for a comma makes "12345.67"
-                            // parse as 12345,67 under a comma-decimal culture. Under a dot-decimal
-                            // culture this parse would change the value.
-                            infantSum = Convert.ToDecimal(slb.infant_sum.Replace(".", ","));
+                            // The sums are stored as text with a dot. Any comma is turned into a
+                            // dot and the text is parsed with the invariant culture, so "12345.67"
+                            // parses as 12345.67 whatever the current culture is.
+                            infantSum = Convert.ToDecimal(slb.infant_sum.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture);
                         }
                         if (!string.IsNullOrEmpty(slb.pensioner_sum))
                         {
-                            pensionerSum = Convert.ToDecimal(slb.pensioner_sum.Replace(".", ","));
+                            pensionerSum = Convert.ToDecimal(slb.pensioner_sum.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture);
                         }
                         if (!string.IsNullOrEmpty(slb.employable_sum))
                         {
-                            employableSum = Convert.ToDecimal(slb.employable_sum.Replace(".", ","));
+                            employableSum = Convert.ToDecimal(slb.employable_sum.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture);
                         }
                     }
 
@@ -332,15 +331,15 @@ namespace GARTARO.Data.CS.LivingWage.Forms
             {
                 if (!string.IsNullOrEmpty(defSlb.infant_sum))
                 {
-                    infantSum = Convert.ToDecimal(defSlb.infant_sum.Replace(".", ","));
+                    infantSum = Convert.ToDecimal(defSlb.infant_sum.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 if (!string.IsNullOrEmpty(defSlb.pensioner_sum))
                 {
-                    pensionerSum = Convert.ToDecimal(defSlb.pensioner_sum.Replace(".", ","));
+                    pensionerSum = Convert.ToDecimal(defSlb.pensioner_sum.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 if (!string.IsNullOrEmpty(defSlb.employable_sum))
                 {
-                    employableSum = Convert.ToDecimal(defSlb.employable_sum.Replace(".", ","));
+                    employableSum = Convert.ToDecimal(defSlb.employable_sum.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture);
                 }
             }
 
@@ -463,7 +462,7 @@ namespace GARTARO.Data.CS.LivingWage.Forms
                 }
                 WebBrowser.InvokeVoidScript("window.externalObj.success", "\"" + commitment_id.ToString() + "\"");
 
-            });
+            }, TaskScheduler.FromCurrentSynchronizationContext());
             return commitment_id.ToString();
         }
 
