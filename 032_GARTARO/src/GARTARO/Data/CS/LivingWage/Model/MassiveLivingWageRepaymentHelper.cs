@@ -135,7 +135,7 @@ namespace GARTARO.Data.CS.LivingWage.Model
 						// MainBank stays unset if no bank contact is found, and it can also stay
 						// unset for a branch whose main bank is missing.
 						paymentReceiver.OGRN = paymentReceiver.MainBank.OGRN;
-						paymentReceiver.Address = StringUtils.Address(deptorAccountRow.bank_post_index, deptorAccountRow.bank_region1, deptorAccountRow.bank_city, deptorAccountRow.bank_a_address, StringUtils.AddressForm.City);
+						paymentReceiver.Address = contactRow == null ? null : StringUtils.Address(deptorAccountRow.bank_post_index, deptorAccountRow.bank_region1, deptorAccountRow.bank_city, deptorAccountRow.bank_a_address, StringUtils.AddressForm.City);
 						paymentReceiver.AccountNumber = deptorAccountRow.account;
 					}
 				}
