@@ -178,14 +178,22 @@ namespace GARTARO.Data.CS.LogProcess
         /// </summary>
         private void AcceptData()
         {
-            if (StartProccess != null)
+            try
             {
-                StartProccess();
+                if (StartProccess != null)
+                {
+                    StartProccess();
+                }
             }
-
-            // Set even if StartProccess is null, so the form can close. If StartProccess throws,
-            // this line is never reached and the form stays uncloseable.
-            startFinished = true;
+            catch (Exception ex)
+            {
+                SendMessage(ex.Message);
+            }
+            finally
+            {
+                // Set even if StartProccess is null or throws, so the form can close.
+                startFinished = true;
+            }
         }
 
         private void ShowAlert()
