@@ -34,7 +34,7 @@ namespace GARTARO.Data.CS.Maintenance
 
         private ConcurrentQueue<string> messageQueue;
 
-        private bool isMessageQueueActive;
+        private volatile bool isMessageQueueActive;
 
         private Guid? managerId;
 
@@ -1010,6 +1010,7 @@ namespace GARTARO.Data.CS.Maintenance
                     WaitAndStopProcess(repairUtilProcess, needCancelationChecker);
 
                     StopMessageQueueBuilding();
+                    thread.Join();
                 }
                 else
                 {
@@ -1118,7 +1119,7 @@ namespace GARTARO.Data.CS.Maintenance
                         ProcessModule moduleInfo = jetComp.MainModule;
                         string moduleFolderName = Path.GetDirectoryName(moduleInfo.FileName);
 
-                        string currentDir = AppDomain.CurrentDomain.BaseDirectory;
+                        string currentDir = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar);
 
                         // Only JETCOMP.exe instances whose module sits in this application's base
                         // folder are killed, so copies started from elsewhere are left running.
@@ -1141,10 +1142,7 @@ namespace GARTARO.Data.CS.Maintenance
             object sender,
             DataReceivedEventArgs e)
         {
-            if (messageQueue != null)
-            {
-                messageQueue.Enqueue(e.Data);
-            }
+            messageQueue?.Enqueue(e.Data);
         }
 
         private void StartMessageQueueBuilding()
