@@ -99,7 +99,7 @@ namespace GARTARO.Data.CS.MajorBank.BO
             IDbTransaction transaction = null;
             try
             {
-                using (transaction = _connection.BeginTransaction(IsolationLevel.ReadCommitted))
+                transaction = _connection.BeginTransaction(IsolationLevel.ReadCommitted);
                 {
                     MajorBankDS ds = _tableAdapter.Fetch(transaction);
                     List<MajorBankModel> modelsToUpdate = _majorBanks.Select((Кредитная_организация g) => g.GetBankModel()).ToList();
@@ -146,10 +146,14 @@ namespace GARTARO.Data.CS.MajorBank.BO
             }
             catch (Exception ex)
             {
-                // Rollback runs after the using block has disposed the transaction.
+                // Rollback runs before the finally block disposes the transaction.
                 transaction?.Rollback();
                 // throw ex resets the stack trace to this line.
                 throw ex;
+            }
+            finally
+            {
+                transaction?.Dispose();
             }
         }
     }
