@@ -360,10 +360,9 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                             var claimItem = new OBVEVO.Data.ClaimItem(strName);
 
                             var creditorClaimHistoryDS = new OBVEVO.Data.CreditorRegistryDS();
-                            // Group payments are read over all dates (DateTime.MaxValue), not up
-                            // to the report date. The status and claimed sum come from the first
-                            // claim of the group only.
-                            OBVEVO.Data.BO.CreditorClaimHistoryBO.GetListHistoryForGroupClaimsByGroupId(currentClaimGroupID, DateTime.MaxValue, creditorClaimHistoryDS);
+                            // Group payments are read up to the report date. The status and
+                            // claimed sum come from the first claim of the group only.
+                            OBVEVO.Data.BO.CreditorClaimHistoryBO.GetListHistoryForGroupClaimsByGroupId(currentClaimGroupID, h, creditorClaimHistoryDS);
                             var claimsByGroup = creditorClaimHistoryDS.CreditorClaimHistory.ToList();
                             var paidSum = claimsByGroup.Sum(g => g.sum_paid);
 
