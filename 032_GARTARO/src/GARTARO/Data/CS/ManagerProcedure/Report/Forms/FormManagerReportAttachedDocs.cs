@@ -66,6 +66,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Forms
             contextMenuShowingHandler = HtmlElement_ContextMenuShowing;
             InitializeComponent();            
             this.manProcId = manProcId;
+            документы = documentList;
             // The page calls this form back directly, so every public method here is reachable
             // from script.
             webBrowser.ObjectForScripting = this;
