@@ -125,6 +125,7 @@ namespace GARTARO.Data.CS.Managers.ManagerAccount.Models
                 AccountNumberAU = account.AccountNumberAU,
                 BankINN = account.BankINN,
                 BankKPP = account.BankKPP,
+                BankOGRN = account.BankOGRN,
                 BankAddress = account.BankAddress
             };
 
