@@ -312,13 +312,13 @@ namespace GARTARO.Data.CS.ProcedureRegister.BO
 
                 // The time is appended only when both hours and minutes are present. The combined
                 // text is parsed with the German culture, which reads day-first dates. The result
-                // is then written back using the current culture's format.
+                // is then written back using the same German format.
                 if (!string.IsNullOrEmpty(hours) && !string.IsNullOrEmpty(minutes))
                 {
                     var nextSessionDateTime =
                         Convert.ToDateTime(procedure.NextSessionDate + " " + hours + ":" + minutes,
                             CultureInfo.CreateSpecificCulture("de-DE"));
-                    procedure.NextSessionDate = nextSessionDateTime.ToString();
+                    procedure.NextSessionDate = nextSessionDateTime.ToString(CultureInfo.CreateSpecificCulture("de-DE"));
                 }
 
                 // Cost is stored as text. Missing or unparsable input becomes "0.0". A parsed
