@@ -257,7 +257,7 @@ namespace GARTARO.Data.CS.ProcedureRegister.DAO
                         {
                             courtProcInfo.ManagerId = reader.GetGuid(0);
                             courtProcInfo.ProcedureType = reader.GetGuid(1);
-                            courtProcInfo.OrderNumber = reader.GetString(2);
+                            courtProcInfo.OrderNumber = !reader.IsDBNull(2) ? reader.GetString(2) : null;
                             courtProcInfo.OrderDate = !reader.IsDBNull(3) ? reader.GetDateTime(3).ToShortDateString() : null;
                             courtProcInfo.FinishDate = !reader.IsDBNull(4) ? reader.GetDateTime(4).ToShortDateString() : null;
                             courtProcInfo.NextSessionDate = !reader.IsDBNull(5) ? reader.GetDateTime(5).ToShortDateString() : null;
@@ -336,13 +336,13 @@ namespace GARTARO.Data.CS.ProcedureRegister.DAO
                             courtDebtorInfo.Inn = reader.GetString(1);
                             courtDebtorInfo.FullName = reader.GetString(2);
                             courtDebtorInfo.ShortName = reader.GetString(3);
-                            courtDebtorInfo.Snils = reader.GetString(4);
-                            courtDebtorInfo.Ogrn = reader.GetString(5);
-                            courtDebtorInfo.Ogrnip = reader.GetString(5);
+                            courtDebtorInfo.Snils = !reader.IsDBNull(4) ? reader.GetString(4) : null;
+                            courtDebtorInfo.Ogrn = !reader.IsDBNull(5) ? reader.GetString(5) : null;
+                            courtDebtorInfo.Ogrnip = !reader.IsDBNull(5) ? reader.GetString(5) : null;
                             // The reader columns map to the address this way: post_index to
                             // PostIndex, region1 to Subject, city to City, and a_address to
                             // Street. House, building and office are not split back out.
-                            courtDebtorInfo.Address = new Address() { PostIndex = reader.GetString(7), Subject = reader.GetString(8), City = reader.GetString(9), Street = reader.GetString(10) };
+                            courtDebtorInfo.Address = new Address() { PostIndex = !reader.IsDBNull(7) ? reader.GetString(7) : null, Subject = !reader.IsDBNull(8) ? reader.GetString(8) : null, City = !reader.IsDBNull(9) ? reader.GetString(9) : null, Street = !reader.IsDBNull(10) ? reader.GetString(10) : null };
                         }
                     }
                 }
