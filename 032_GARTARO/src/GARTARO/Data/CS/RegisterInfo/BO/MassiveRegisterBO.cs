@@ -253,7 +253,7 @@ namespace GARTARO.Data.CS.RegisterInfo.BO
                     else if (filterProps.ProcedureDate != default)
                     {
                         string procedureDate = FormatDate(filterProps.ProcedureDate, ListSeparateChar);
-                        searchBuilder.AppendLine($" WHERE (MP.proc_start_resolute IS NOT NULL AND MP.proc_start_resolute <= {oleStrMark}{procedureDate}{oleStrMark}) OR (MP.proc_start_resolute IS NULL AND MP.procedure_start <= {oleStrMark}{procedureDate}{oleStrMark})");
+                        searchBuilder.AppendLine($" WHERE ((MP.proc_start_resolute IS NOT NULL AND MP.proc_start_resolute <= {oleStrMark}{procedureDate}{oleStrMark}) OR (MP.proc_start_resolute IS NULL AND MP.procedure_start <= {oleStrMark}{procedureDate}{oleStrMark}))");
                     }
                     else if (filterProps.PublicationDate != default)
                     {
