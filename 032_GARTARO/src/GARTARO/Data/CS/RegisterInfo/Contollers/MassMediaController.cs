@@ -97,6 +97,10 @@ namespace GARTARO.Data.CS.RegisterInfo.Contollers
                 var managerProcedure = ManagerProcedureBO.GetByManProcId(publication.ManProcId);
                 ManagerProcedureRow manproc = managerProcedure.ManagerProcedure.FirstOrDefault();
             }
+            else
+            {
+                return;
+            }
             DateTime? publicationDate;
             // An unset date is stored as null rather than as DateTime.MinValue.
             if (publication.PublicationDate == default(DateTime))
