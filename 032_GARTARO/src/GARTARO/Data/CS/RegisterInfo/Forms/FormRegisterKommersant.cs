@@ -85,13 +85,21 @@ namespace GARTARO.Data.CS.RegisterInfo.Forms
                 // touches the WebView2 control.
                 this.BeginInvoke((MethodInvoker)delegate
                 {
-                    // Uses the filters from the last GetDataByFilters call; it is null if the page
-                    // never filtered.
-                    RegisterKommersantController.SetRegistrationProps(_paramsModel);
+                    try
+                    {
+                        // Uses the filters from the last GetDataByFilters call; it is null if the page
+                        // never filtered.
+                        RegisterKommersantController.SetRegistrationProps(_paramsModel);
 
-                    var model = RegisterKommersantController.OpenMassMediaForm(_mailId, _userId, _list, this, false);
+                        var model = RegisterKommersantController.OpenMassMediaForm(_mailId, _userId, _list, this, false);
 
-                    ucWebView2Container.InvokeExternalObjectSuccess(id, JsonConvert.SerializeObject(model));
+                        ucWebView2Container.InvokeExternalObjectSuccess(id, JsonConvert.SerializeObject(model));
+                    }
+                    catch (Exception uiEx)
+                    {
+                        log.Error("Произошла ошибка при попытке открыть форму Параметры массовой публикации", uiEx);
+                        ucWebView2Container.InvokeExternalObjectFail(id, uiEx.Message);
+                    }
                 });
             }
             catch (Exception ex)
