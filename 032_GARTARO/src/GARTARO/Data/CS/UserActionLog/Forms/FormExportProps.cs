@@ -90,9 +90,11 @@ namespace GARTARO.Data.CS.UserActionLog.Forms
             Task<DateTime> task = Task.Run(() => controller.GetEarliestLogDate(DB.g_Connection, procedureGuids));
             task.ContinueWith(
                 t => {
-                    // Cursor and Enabled are set from a pool thread here, without marshalling to
-                    // the UI thread.
-                    ChangeCursorWhileLoading(Cursors.Default, true);
+                    // Cursor and Enabled are set on the UI thread, marshalled from this pool thread.
+                    if (!IsDisposed)
+                    {
+                        BeginInvoke(new Action(() => ChangeCursorWhileLoading(Cursors.Default, true)));
+                    }
                     if (!t.IsFaulted)
                     {
                         var date = t.Result;
