@@ -44,9 +44,13 @@ namespace GARTARO.Data.CS.UserPermission.Forms
 
         private void btnAssignManagerProcedure_Click(object sender, EventArgs e)
         {
+            if (cbAvailableProjectGroups.SelectedValue == null)
+            {
+                return;
+            }
             DialogResult = DialogResult.OK;
             // SelectedValue is cast to int, so group Ids must be ints and a group must be
-            // selected; with an empty list the cast fails.
+            // selected; with no selection the dialog stays open.
             NewProjectGroup = _availableProjectGroups.FirstOrDefault(pg => pg.Id == (int)cbAvailableProjectGroups.SelectedValue);
             GoogleAnalytics.Instance().SendAction("Рабочие группы","Изменение рабочей группы","Перенос процедуры в рабочую группу");
             Close();
