@@ -79,9 +79,9 @@ namespace GARTARO.Data.CS.WorkCalendar
             // The form is disabled and shows a wait cursor until the alert task finishes; the
             // continuation runs even if the alert throws.
             StartAsyncOperation();
-            Task.Run(delegate { Alert.Info(View, message); }).ContinueWith(t =>
+            Task.Run(delegate { InvokeOnView(() => Alert.Info(View, message)); }).ContinueWith(t =>
             {
-                FinishAsyncOperation();
+                InvokeOnView(FinishAsyncOperation);
             });
         }
 
@@ -90,6 +90,19 @@ namespace GARTARO.Data.CS.WorkCalendar
             // Marshals the close onto the UI thread because script calls may arrive on another
             // thread; does nothing if no form is attached.
             View?.Invoke(new System.Action(CloseFormInner));
+        }
+
+        private void InvokeOnView(System.Action action)
+        {
+            var view = View;
+            if (view != null && view.InvokeRequired)
+            {
+                view.Invoke(action);
+            }
+            else
+            {
+                action();
+            }
         }
 
         private void CloseFormInner()
