@@ -324,9 +324,9 @@ namespace OBVEVO.Data.CS.PGBackup
 
             startInfo.Arguments = $"-h {QuoteArgument(server)} -p {QuoteArgument(port)} -U {QuoteArgument(username)} -c -1 --if-exists -e --verbose -Fc -d {QuoteArgument(dbname)} {QuoteArgument(filePath)}";
 
-            // Unlike Backup, this always calls Add, which throws if the inherited environment
-            // already has PGPASSWORD.
-            startInfo.EnvironmentVariables.Add("PGPASSWORD", password);
+            // Unlike Backup, the given password replaces any PGPASSWORD inherited from the
+            // parent environment.
+            startInfo.EnvironmentVariables["PGPASSWORD"] = password;
             startInfo.EnvironmentVariables.Add("PGCLIENTENCODING", "UTF-8");
             startInfo.StandardErrorEncoding = Encoding.UTF8;
             startInfo.UseShellExecute = false;
