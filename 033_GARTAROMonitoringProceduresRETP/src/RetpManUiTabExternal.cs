@@ -105,7 +105,8 @@ namespace GARTARO.MonitoringProcedures.RETP
             // The callback is looked up on the top window and in each iframe. Errors from
             // cross-origin frames or from the callback itself are swallowed, so one frame cannot
             // stop delivery to the others.
-            string script = "(function(){var deliver=function(win){try{if(win&&typeof win['" + callbackName + "']==='function')win['" + callbackName + "'](" + args + ");}catch(e){}};deliver(window);var frames=document.querySelectorAll('iframe');for(var i=0;i<frames.length;i++){try{deliver(frames[i].contentWindow);}catch(e){}}})();";
+            string callbackLiteral = WebView2Adapter.JavascriptCodeHelper.GetArgsString(callbackName ?? string.Empty);
+            string script = "(function(){var deliver=function(win){try{if(win&&typeof win[" + callbackLiteral + "]==='function')win[" + callbackLiteral + "](" + args + ");}catch(e){}};deliver(window);var frames=document.querySelectorAll('iframe');for(var i=0;i<frames.length;i++){try{deliver(frames[i].contentWindow);}catch(e){}}})();";
             // Blocks the worker thread until the script has run, so responses go out in the same
             // order the lock hands them out.
             _executor.ExecuteScriptAsync(script).GetAwaiter().GetResult();
