@@ -91,6 +91,8 @@ namespace DuplicateControl.Commands
                         return;
                     }
                     MainViewModel.ViewModel.IsPreload = true;
+                    try
+                    {
                     // Replaces the whole list instead of editing it, so bindings must follow the
                     // property change. Companies are wrapped as LegalViewModel and people as
                     // IndividualViewModel, which is the type CheckMain compares.
@@ -111,9 +113,12 @@ namespace DuplicateControl.Commands
                     // Exclusions belong to the previous search and are dropped with it.
                     _viewModel.ExcludedContacts.Clear();
                     _viewModel.LastTerm = term;
-                    // If the search throws, this line is never reached and the preload flag stays
-                    // set.
+                    }
+                    finally
+                    {
+                    // The preload flag is cleared even if the search throws.
                     MainViewModel.ViewModel.IsPreload = false;
+                    }
 
                 }));
             }
@@ -190,9 +195,11 @@ namespace DuplicateControl.Commands
             {
                 return _moreCommand ?? (_moreCommand = new Command(d =>
                 {
-                    // The preload flag covers the database call; it is not reset if the call
+                    // The preload flag covers the database call; it is reset even if the call
                     // throws.
                     MainViewModel.ViewModel.IsPreload = true;
+                    try
+                    {
                     var el = d as ContactViewModel;
                     var buffModel = el.Contact;
                     // The detailed record replaces the short one on the same view model, so the
@@ -203,7 +210,11 @@ namespace DuplicateControl.Commands
                         DataContext = el
                     };
                     PageNavigation.NavigatePage.Execute(wnd);
+                    }
+                    finally
+                    {
                     MainViewModel.ViewModel.IsPreload = false;
+                    }
                 }));
             }
         }
