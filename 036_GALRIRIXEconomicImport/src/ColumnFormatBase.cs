@@ -74,8 +74,8 @@ namespace GALRIRIX.Economic.Import
                 //а знаки, указывающие на парсер данного
                 //пользовательского поля (Parsers), теперь Name==*
                 Stack<string> stack_cf = null;
-                // Custom-field names are consumed in saved order, so CustomFieldNames must be
-                // assigned before this setter runs. That depends on the XML element order.
+                // Custom-field names are consumed in saved order. If CustomFieldNames is
+                // assigned after this setter runs, its setter applies the names instead.
                 if (!string.IsNullOrEmpty(m_CustomFieldNames))
                 {
                     stack_cf = new Stack<string>();
@@ -125,7 +125,14 @@ namespace GALRIRIX.Economic.Import
                 // An empty or whitespace value keeps the previous names; a null value throws.
                 string val = value.Trim();
                 if (!String.IsNullOrEmpty(val))
+                {
                     m_CustomFieldNames = val;
+                    string[] cf_names = val.Split(',');
+                    int k = 0;
+                    foreach (ICellParser cp in Parsers)
+                        if (typeof(CustomFieldFormatBase).IsAssignableFrom(cp.GetType()) && k < cf_names.Length)
+                            cp.Name = cf_names[k++];
+                }
             }
             get
             {
