@@ -66,8 +66,8 @@ namespace GALRIRIX.Economic.Import
 
         public OptionsBase()
         {
-            // Built from the current field objects. Load later replaces those fields with copies,
-            // and this array still points at the old Option instances.
+            // Built from the current field objects. Load later replaces those fields with copies
+            // and puts the copies in this array in place of the old objects.
             listOptions = new Option[4] { OptDoNotCheckDuplicates, OptVerboseOutput, OptDoNotNoteImportSource, OptWriteAbsolutePathForFile };
         }
 
@@ -97,6 +97,8 @@ namespace GALRIRIX.Economic.Import
             OptVerboseOutput = o.OptVerboseOutput.Copy();
             OptDoNotNoteImportSource = o.OptDoNotNoteImportSource.Copy();
             OptWriteAbsolutePathForFile = o.OptWriteAbsolutePathForFile.Copy();
+            Option[] copies = { OptDoNotCheckDuplicates, OptVerboseOutput, OptDoNotNoteImportSource, OptWriteAbsolutePathForFile };
+            listOptions = Array.ConvertAll(listOptions, opt => Array.Find(copies, c => c.Equals(opt)) ?? opt);
         }
         #endregion
     }
