@@ -366,8 +366,9 @@ namespace GALRIRIX.Economic.Import
             CreateSourceBatch(typeSpec);
 
             step_ChooseTable.DataLoad(m_SourceBatch, Settings);            
-            // This handler is added on every pass through this step, so returning here several
-            // times stacks double-click handlers.
+            // The handler is removed before being added, so returning here several times keeps
+            // a single double-click handler.
+            step_ChooseTable.FirstLineDoubleClickEvent -= new Step_ChooseTable.FirstLineDoubleClickHandler(ClickNextStep);
             step_ChooseTable.FirstLineDoubleClickEvent += new Step_ChooseTable.FirstLineDoubleClickHandler(ClickNextStep);
 
             // Resuming an unfinished session loads the source and jumps straight to parsing the
