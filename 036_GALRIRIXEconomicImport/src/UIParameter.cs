@@ -21,17 +21,17 @@ namespace GALRIRIX.Economic.Import
 
 		public object Id
 		{
-			set { AddValue(PARAM_ID, value); }
+			set { this.values[PARAM_ID] = value; }
 			get { return GetValue(PARAM_ID); }
 		}
 		public string Name
 		{
-			set { AddValue(PARAM_NAME, value); }
+			set { this.values[PARAM_NAME] = value; }
 			get { return GetValue(PARAM_NAME) as string; }
 		}
 		public object Obj
 		{
-			set { AddValue(PARAM_OBJECT, value); }
+			set { this.values[PARAM_OBJECT] = value; }
 			get { return GetValue(PARAM_OBJECT); }
 		}
 
