@@ -81,7 +81,7 @@ namespace valvinia.mod.bind_ama
         public virtual string сохранить_в_процедуре(valvinia.mod.IПроцедура процедура, string относительный_путь, string textContent, byte[] binaryContent, bool открыть_UI = false)
         {
             // The progress form is shown before any work. On success it is closed before
-            // returning. On an exception the catch never calls CloseForm, and the exception is
+            // returning. On an exception the catch closes it too, and the exception is
             // still rethrown.
             IProgress2 lf = Progress2.Create();
             lf.ShowForm("Сохранение офисного документа", false, m_owner_form);
@@ -108,6 +108,7 @@ namespace valvinia.mod.bind_ama
             {
                 _log.Error("Ошибка при сохранении документа из модуля.", ex);
                 Alert.Error("Произошла ошибка при сохранении документа из модуля.", ex);
+                lf.CloseForm();
 
                 // Bare throw keeps the original stack trace for callers after the error has been
                 // logged and shown.
@@ -203,7 +204,7 @@ namespace valvinia.mod.bind_ama
         /// <summary>
         /// Writes a temporary .html next to docPath with the same base name, has HtmlToWord convert
         /// it, then deletes it. The temporary file would collide with an existing .html of that
-        /// name, which is overwritten.
+        /// name, whose content is restored afterwards.
         /// </summary>
         private static void ConvertHtmlToDoc(IProgress2 lf, string docPath, string htmlContent)
         {
@@ -212,17 +213,26 @@ namespace valvinia.mod.bind_ama
             string htmlPath = Path.Combine(directory, baseName + ".html");
 
             lf.AddMessageToLog("Сохраняем HTML в '" + htmlPath + "'..");
+            byte[] existingHtml = File.Exists(htmlPath) ? File.ReadAllBytes(htmlPath) : null;
             File.WriteAllText(htmlPath, htmlContent, Encoding.UTF8);
 
-            lf.AddMessageToLog("Преобразуем в '" + docPath + "'..");
-            // The Word file is expected to appear at docPath, that is, the temporary path with a
-            // .doc extension. docPath itself is not passed to the converter.
-            OBVEVO.Reports.BO.ComBO.HtmlToWord(htmlPath, true, false);
+            try
+            {
+                lf.AddMessageToLog("Преобразуем в '" + docPath + "'..");
+                // The Word file is expected to appear at docPath, that is, the temporary path with a
+                // .doc extension. docPath itself is not passed to the converter.
+                OBVEVO.Reports.BO.ComBO.HtmlToWord(htmlPath, true, false);
+            }
+            finally
+            {
+                if (existingHtml != null)
+                    File.WriteAllBytes(htmlPath, existingHtml);
+            }
 
             lf.AddMessageToLog("Удаляем '" + htmlPath + "'..");
             // The existence check keeps cleanup from failing the save when the converter has
             // already removed or moved the temporary file.
-            if (File.Exists(htmlPath))
+            if (existingHtml == null && File.Exists(htmlPath))
                 File.Delete(htmlPath);
         }
 
