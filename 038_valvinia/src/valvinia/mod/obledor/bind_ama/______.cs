@@ -146,9 +146,8 @@ namespace valvinia.mod.obledor.bind_ama
 
         /// <summary>
         /// If the user does not reuse the court act, the host's court documents form opens, and the
-        /// path is looked up again once it closes. Because the lookup reads the procedure cache
-        /// first, a path already cached for this procedure is returned unchanged even if a new
-        /// document was added.
+        /// path is looked up again once it closes. The cached path for this procedure is dropped
+        /// before that lookup, so a newly added document is found.
         /// </summary>
         protected override string Добавить_Копию_Суд_Акта(Guid manprocId, Guid managerId, Guid? manprocDocId = null, DateTime? startProcedureDate = null)
         {
@@ -166,6 +165,7 @@ namespace valvinia.mod.obledor.bind_ama
             }
             // Открываем для подгрузки судебного акта стандартную форму "Судебные документы по процедуре"
             _bridge.OpenCourtDocumentForm(manprocId, managerId);
+            _procedurePathCache.Remove(manprocId);
             return Получить_путь_до_судебного_акта(manprocId, manprocDocId, startProcedureDate);
         }
 
