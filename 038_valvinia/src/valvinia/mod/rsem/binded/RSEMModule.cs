@@ -17,8 +17,8 @@ namespace valvinia.mod.rsem.binded
         }
 
         /// <summary>
-        /// Returns the service message on failure and null on success. An exception also returns
-        /// null, so callers cannot tell it apart from success.
+        /// Returns the service message on failure and null on success. An exception returns
+        /// the exception message, so it is reported as a failure.
         /// </summary>
         public string SendByCreditorModel(CreditorSentModel sentData)
         {
@@ -35,6 +35,7 @@ namespace valvinia.mod.rsem.binded
             {
                 _log.Error($"Модуль RSEM: Необработанная ошибка!", ex);
                 _bridge?.SendExceptionInfo(ex.GetType().ToString(), ex.Message, ex.StackTrace);
+                return ex.Message;
             }
             return null;
         }
