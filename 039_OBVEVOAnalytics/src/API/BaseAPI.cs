@@ -68,16 +68,21 @@ namespace OBVEVO.Analytics.API
             get
             {
                 _log.DebugFormat("FreeClient Get: количество клиентов = {0}", _Clients.Count);
-                // The list is not synchronized, so concurrent requests can both pick the same idle
-                // client before either marks it busy.
-                NetClient localClient = _Clients.FirstOrDefault(c => !c.IsWorking);
-                if (_Clients.Count == 0 || localClient == null)
+                // The list is locked and the chosen client is marked busy before the lock is
+                // released, so concurrent requests never share a client.
+                lock (_Clients)
                 {
-                    NetClient newClien = _NetClientInstance;
-                    _Clients.Add(newClien);
-                    return newClien;
+                    NetClient localClient = _Clients.FirstOrDefault(c => !c.IsWorking);
+                    if (_Clients.Count == 0 || localClient == null)
+                    {
+                        NetClient newClien = _NetClientInstance;
+                        newClien.IsWorking = true;
+                        _Clients.Add(newClien);
+                        return newClien;
+                    }
+                    localClient.IsWorking = true;
+                    return localClient;
                 }
-                return localClient;
             }
         }
 
@@ -98,9 +103,8 @@ namespace OBVEVO.Analytics.API
             {
                 localClient = _FreeClient;
                 localClient.IsWorking = true;
-                // Headers.Add on a reused client adds the user-agent again each call, which is
-                // allowed since the header already exists.
-                localClient.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 8.0; Windows NT 6.1; Trident/4.0; PAUAnalytics)");
+                // The indexer replaces the user-agent on a reused client instead of appending it.
+                localClient.Headers["user-agent"] = "Mozilla/4.0 (compatible; MSIE 8.0; Windows NT 6.1; Trident/4.0; PAUAnalytics)";
                 return localClient.DownloadString(url);
             }
             catch (WebException ex)
