@@ -3,6 +3,7 @@ using OBVEVO.Analytics.Serialization;
 using OBVEVO.Common;
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Web.Script.Serialization;
 
 namespace OBVEVO.Analytics.API
@@ -79,13 +80,13 @@ namespace OBVEVO.Analytics.API
             {
                 try
                 {
-                    // Query values and options are inserted without URL encoding, so characters
-                    // such as & or # in them change the request.
-                    string url = string.Format(getUrl, _server, AuthToken, value, 20, offset, _version)
+                    // Query values and options are URL encoded, so characters such as & or #
+                    // in them stay part of the value.
+                    string url = string.Format(getUrl, _server, AuthToken, Enc(value), 20, offset, _version)
                         + string.Format(getSearchOptions,
-                            options.Category, options.Region, options.City,
-                            options.Street, options.OGRN, options.INN,
-                            options.OKPO, options.BIK, options.KPP, options.Court);
+                            Enc(options.Category), Enc(options.Region), Enc(options.City),
+                            Enc(options.Street), Enc(options.OGRN), Enc(options.INN),
+                            Enc(options.OKPO), Enc(options.BIK), Enc(options.KPP), Enc(options.Court));
                     var strResult = GetResponse(url);
 
                     result = serializer.Deserialize<SimpleRequest<QueryContacts>>(strResult);
@@ -117,7 +118,7 @@ namespace OBVEVO.Analytics.API
                 var strResult = GetResponse(string.Format("{0}/ama.php?action=separate-authority&type=russian_post&auth_token={1}", _server, AuthToken));
                 // The service can return one bare object or a wrapped list, so the shape is
                 // checked first; in both cases the caller gets a list.
-                if (IsSingleJsonObj(strResult))
+                if (IsSingleJsonObj(strResult) && !IsWrappedList(strResult))
                 {
                     var postContact = serializer.Deserialize<ContactMimelioSeparated>(strResult);
                     return new List<object> { postContact };
@@ -128,7 +129,7 @@ namespace OBVEVO.Analytics.API
                 // tell these apart.
                 if (result == null) return null;
                 
-                return result.data.items;
+                return result.data.items.Select(i => (object)serializer.ConvertToType<ContactMimelioSeparated>(i)).ToList();
             }
             catch (Exception ex)
             {
@@ -256,6 +257,17 @@ namespace OBVEVO.Analytics.API
             }
         }        
         #endregion
+
+        private static string Enc(object v)
+        {
+            return v == null ? string.Empty : Uri.EscapeDataString(v.ToString());
+        }
+
+        private bool IsWrappedList(string str)
+        {
+            var obj = serializer.DeserializeObject(str) as IDictionary<string, object>;
+            return obj != null && obj.ContainsKey("data");
+        }
 
         /// <summary>
         /// Counts braces to detect a single top-level object. Braces inside string values are
