@@ -94,11 +94,11 @@ namespace OBVEVO.Analytics.API
             {
                 try
                 {
-                    string url = string.Format(getUrl, Server, Token, value, 20, offset, version)
+                    string url = string.Format(getUrl, Server, Token, Enc(value), 20, offset, version)
                         + string.Format(getSearchOptions,
-                            options.Category, options.Region, options.City,
-                            options.Street, options.OGRN, options.INN,
-                            options.OKPO, options.BIK, options.KPP, options.Court);
+                            Enc(options.Category), Enc(options.Region), Enc(options.City),
+                            Enc(options.Street), Enc(options.OGRN), Enc(options.INN),
+                            Enc(options.OKPO), Enc(options.BIK), Enc(options.KPP), Enc(options.Court));
                     var strResult = GetResponse(url);
                     // As in ManagerSearchAPI, the URL is stored only after a successful response.
                     CurrentRequestText = url;
@@ -155,6 +155,11 @@ namespace OBVEVO.Analytics.API
             }
         }
         
+        private static string Enc(object v)
+        {
+            return v == null ? string.Empty : Uri.EscapeDataString(v.ToString());
+        }
+
         #endregion
         #region Events
 
