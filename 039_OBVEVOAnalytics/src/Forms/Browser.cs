@@ -41,15 +41,18 @@ namespace OBVEVO.Analytics.Forms
         /// </summary>
         public void Navigate(string url)
         {
-            try
+            while (true)
             {
-                base.Navigate(url);
-            }
-            catch (Exception ex)
-            {
-                Browser.log.Error(ex.ToString());
-                Application.DoEvents();
-                Navigate(url);
+                try
+                {
+                    base.Navigate(url);
+                    return;
+                }
+                catch (Exception ex)
+                {
+                    Browser.log.Error(ex.ToString());
+                    Application.DoEvents();
+                }
             }
         }
         public void Navigate(Uri url)
@@ -132,7 +135,9 @@ namespace OBVEVO.Analytics.Forms
         public override bool PreProcessMessage(ref Message msg)
         {
             // Backspace outside of input fields is swallowed so it does not navigate back
-            if (msg.Msg == WM_KEYDOWN && msg.WParam == (IntPtr)VK_BACK && Document.ActiveElement != null && Document.ActiveElement.TagName != "INPUT")
+            if (msg.Msg == WM_KEYDOWN && msg.WParam == (IntPtr)VK_BACK && Document.ActiveElement != null && Document.ActiveElement.TagName != "INPUT"
+                && Document.ActiveElement.TagName != "TEXTAREA"
+                && !string.Equals(Document.ActiveElement.GetAttribute("isContentEditable"), "true", StringComparison.OrdinalIgnoreCase))
             {
                 return true;
             }
@@ -375,7 +380,8 @@ namespace OBVEVO.Analytics.Forms
         public static extern bool InternetGetCookie(string url, string cookieName, StringBuilder cookieData, ref int size);
 
         /// <summary>
-        /// Reads all cookies for the current URL into a 1024-character buffer; the static cookie
+        /// Reads all cookies for the current URL into a 1024-character buffer, enlarged when the
+        /// cookies need more; the static cookie
         /// field is shared by every instance.
         /// </summary>
         public void SaveCookie()
@@ -383,7 +389,11 @@ namespace OBVEVO.Analytics.Forms
             int size = 1024;
 
             StringBuilder sb = new StringBuilder(size);
-            InternetGetCookie(Url.ToString(), null, sb, ref size);
+            if (!InternetGetCookie(Url.ToString(), null, sb, ref size) && size > sb.Capacity)
+            {
+                sb = new StringBuilder(size);
+                InternetGetCookie(Url.ToString(), null, sb, ref size);
+            }
             cookie = sb.ToString();
         }
 
