@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Runtime.Serialization;
 using Newtonsoft.Json;
 
@@ -152,9 +153,9 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI.Models {
             }
             set {
                 // TryParse uses the current culture, and a result without an offset is treated as
-                // local before conversion to UTC. Null or unparsable input resets to MinValue.
+                // UTC, matching the getter's output. Null or unparsable input resets to MinValue.
                 DateTime efrsbPublishDate = DateTime.MinValue;
-                if (DateTime.TryParse(value, out efrsbPublishDate)) {
+                if (DateTime.TryParse(value, CultureInfo.CurrentCulture, DateTimeStyles.AssumeUniversal | DateTimeStyles.AdjustToUniversal, out efrsbPublishDate)) {
                     this.efrsbPublishDateVal = efrsbPublishDate.ToUniversalTime();
                 } else {
                     this.efrsbPublishDateVal = DateTime.MinValue;
