@@ -12,6 +12,7 @@ namespace OBVEVO.Analytics.RussianPost.Models
          Ids = lstIds;
         }
 
+        [DataMember]
         public List<int> Ids { get; set; }
     }
 }
