@@ -25,7 +25,7 @@ namespace CAdES
                     }
 
                     // Вызываем асинхронный метод и ждем результат блокируя поток
-                    var response = Task.Run(async () => await client.PostAsync(url, content)).Result;
+                    var response = Task.Run(async () => await client.PostAsync(url, content)).GetAwaiter().GetResult();
 
                     // Non-2xx status raises HttpRequestException, which the catch below rewraps
                     // with the URL.
@@ -57,7 +57,7 @@ namespace CAdES
                 {
                     // Unlike Post, network failures and timeouts return null instead of throwing,
                     // so callers must null-check.
-                    return Task.Run(async () => await client.GetByteArrayAsync(url)).Result;
+                    return Task.Run(async () => await client.GetByteArrayAsync(url)).GetAwaiter().GetResult();
                 }
                 catch (TaskCanceledException)
                 {
