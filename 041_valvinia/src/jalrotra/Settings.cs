@@ -24,7 +24,9 @@ namespace jalrotra
 
         public void Store()
         {
-            using (StreamWriter writer = new StreamWriter(prep_fpath()))
+            string fpath = prep_fpath();
+            Directory.CreateDirectory(Path.GetDirectoryName(fpath));
+            using (StreamWriter writer = new StreamWriter(fpath))
             {
                 xml_serializer.Serialize(writer, this);
             }
@@ -70,7 +72,7 @@ namespace jalrotra
         private static string prep_fpath() {
             string folderPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData);
             // The settings file location under the roaming application-data folder is fixed; Store
-            // fails if this folder does not exist.
+            // creates this folder if it does not exist.
             return Path.Combine(folderPath, @"EvvoTo\evrono\settings.xml");
         }
     }
