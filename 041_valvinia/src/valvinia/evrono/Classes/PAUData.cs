@@ -91,11 +91,11 @@ namespace valvinia.evrono.Classes
                         номер_дела = debt.номер_дела,
                         номер_сообщения_в_ефрсб = debt.номер_сообщения_в_ефрсб,
                         паспорт = new JSONDebtorPassport{
-                            серия = debt.паспорт.серия,
-                            номер = debt.паспорт.номер,
+                            серия = debt.паспорт != null ? debt.паспорт.серия : default,
+                            номер = debt.паспорт != null ? debt.паспорт.номер : default,
                             выдан = NormText(debt.паспорт != null ? debt.паспорт.выдан : null),
-                            дата = debt.паспорт.дата,
-                            код = debt.паспорт.код
+                            дата = debt.паспорт != null ? debt.паспорт.дата : default,
+                            код = debt.паспорт != null ? debt.паспорт.код : default
                         },
                         PostAddress = NormText(letterAddr),
                         тип_процедуры = proctype
