@@ -178,8 +178,7 @@ namespace valvinia.evrono.Forms
             var options = new CoreWebView2EnvironmentOptions(
                 additionalBrowserArguments:
                     string.Join(" ", new[] {
-                          "--disable-web-security"
-                          ,"--disable-features=msSmartScreenProtection"
+                          "--disable-features=msSmartScreenProtection"
                           ,"--disable-features=DownloadWarnings"
                       }.Where(s => !string.IsNullOrWhiteSpace(s)))
             );
