@@ -108,14 +108,12 @@ namespace valvinia.evrono.Forms
             // Базовые аргументы браузера
             var browserArgs = new List<string>();
 
-            browserArgs.Add("--disable-features=VizDisplayCompositor");
+            browserArgs.Add("--disable-features=VizDisplayCompositor,msSmartScreenProtection,DownloadWarnings");
             browserArgs.Add("--disable-background-timer-throttling");
             browserArgs.Add("--disable-background-networking");
             browserArgs.Add("--disable-renderer-backgrounding");
 
             // Отключаем ненужные функции
-            browserArgs.Add("--disable-features=msSmartScreenProtection");
-            browserArgs.Add("--disable-features=DownloadWarnings");
             browserArgs.Add("--disable-ipc-flooding-protection");
             browserArgs.Add("--disable-background-mode");
 
