@@ -143,8 +143,8 @@ namespace GARTARO.MonitoringProcedures.Main
         }
 
         /// <summary>
-        /// Script is only queued when called off the UI thread; a call made on the UI thread, or
-        /// after disposal, does nothing.
+        /// Script is queued when called off the UI thread and run directly when called on the UI
+        /// thread; a call made after disposal does nothing.
         /// </summary>
         public void InvokeScript(string script, params object[] args)
         {
@@ -154,6 +154,10 @@ namespace GARTARO.MonitoringProcedures.Main
                 Action<string> action = InvokeScriptLocal;
 
                 BeginInvoke(action, code);
+            }
+            else if (!IsDisposed)
+            {
+                InvokeScriptLocal(JavascriptCodeHelper.GetJavascriptCode(script, args));
             }
         }
 
