@@ -44,7 +44,7 @@ namespace GARTARO.MonitoringProcedures.ProcedureList.Controllers {
                     errorText.AppendLine("Произошла ошибка при получении списка рабочих групп, к которым нет доступа у текущего пользователя, на вкладке \"Процедуры\", формы мониторинга процедур.");
                     errorText.AppendFormat("Текст ошибки: \"{0}\"", ex.Message);
                     _log.Error(errorText.ToString());
-                    _projectGroupsWithNoAccess = new int[] { };
+                    throw;
                 }
             }
             else {
