@@ -503,12 +503,12 @@ namespace GARTARO.MonitoringProcedures.ProcedureList.DAO
             if (query.NextSessionDateSearch != null)
             {
                 if (sb.Length > 0) sb.Append("AND ");
-                sb.Append("MP.next_session_date BETWEEN @next_session_date0 AND @next_session_date1 ");
+                sb.Append("MP.next_session_date >= @next_session_date0 AND MP.next_session_date < @next_session_date1 ");
                 if (addCmdParameters)
                 {
                     // Only the date part is used. The range runs from midnight to the next
-                    // midnight, for example 05.03 00:00 to 06.03 00:00; BETWEEN includes both
-                    // ends.
+                    // midnight, for example 05.03 00:00 to 06.03 00:00; the start is included
+                    // and the end is excluded.
                     var date0 = query.NextSessionDateSearch.Value.Date;
                     DBCommandsHelper.AddParameterWithValue(cmd, "@next_session_date0", 
                         DbType.Date, date0
