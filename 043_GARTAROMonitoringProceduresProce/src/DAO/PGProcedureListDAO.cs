@@ -355,9 +355,9 @@ namespace GARTARO.MonitoringProcedures.ProcedureList.DAO
             if (query.NextSessionDateSearch != null)
             {
                 if (sb.Length > 0) sb.Append("AND ");
-                sb.Append("MP.next_session_date BETWEEN @next_session_date0 AND @next_session_date1 ");
-                // Each bound is sent as DbType.DateTime, so the range includes midnight of the
-                // next day.
+                sb.Append("MP.next_session_date >= @next_session_date0 AND MP.next_session_date < @next_session_date1 ");
+                // Each bound is sent as DbType.DateTime; the upper bound is exclusive, so the
+                // range excludes midnight of the next day.
                 var date0 = query.NextSessionDateSearch.Value.Date;
                 DBCommandsHelper.AddParameterWithValue(cmd, "@next_session_date0",
                     DbType.DateTime, date0
