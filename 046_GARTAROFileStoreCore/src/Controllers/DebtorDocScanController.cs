@@ -121,9 +121,7 @@ namespace GARTARO.FileStore.Core.Controllers
 
                     // If the old file is already gone, this branch returns null even when the user
                     // answered "yes".
-                    if (_alert.YesNo(owner, text) && File.Exists(sameTypeDocPath))
-                        File.Delete(sameTypeDocPath);
-                    else
+                    if (!_alert.YesNo(owner, text) || !File.Exists(sameTypeDocPath))
                         return null;
                 }
 
@@ -135,7 +133,11 @@ namespace GARTARO.FileStore.Core.Controllers
 
                 var filePath = Path.Combine(managerFolder, name);
 
-                File.Copy(document.FilePath, filePath, true);
+                if (!IsSamePath(document.FilePath, filePath))
+                    File.Copy(document.FilePath, filePath, true);
+
+                if (sameTypeDoc != null && !IsSamePath(sameTypeDoc.FilePath, filePath))
+                    File.Delete(sameTypeDoc.FilePath);
 
                 document.FilePath = filePath;
 
@@ -214,6 +216,11 @@ namespace GARTARO.FileStore.Core.Controllers
             var docListCopy = documents.Clone();
             FMPathConverter.RemoveFMPath(docListCopy, _bridge.GetDebtorFolderPath(_debtorId, _managerId));
             _bridge.SaveDebtorDocumentScanList(_debtorId, docListCopy);
+        }
+
+        private static bool IsSamePath(string a, string b)
+        {
+            return string.Equals(Path.GetFullPath(a), Path.GetFullPath(b), StringComparison.OrdinalIgnoreCase);
         }
 
         private void DeleteNotExistFilesFromList(DocumentScanList docList)
