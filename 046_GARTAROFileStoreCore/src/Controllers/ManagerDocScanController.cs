@@ -181,6 +181,7 @@ namespace GARTARO.FileStore.Core.Controllers
                 // Null and empty types are treated as equal.
                 var sameTypeDoc = docList.DocumentsList.FirstOrDefault(doc => (doc.Type ?? "") == (document.Type ?? ""));
 
+                string oldDocPath = null;
                 if (sameTypeDoc != null)
                 {
                     string sameTypeDocPath = sameTypeDoc.FilePath;
@@ -192,7 +193,7 @@ namespace GARTARO.FileStore.Core.Controllers
                     // If the old file no longer exists, this returns null even when the user
                     // answered "yes".
                     if (_alert.YesNo(owner, text) && File.Exists(sameTypeDocPath))
-                        File.Delete(sameTypeDocPath);
+                        oldDocPath = sameTypeDocPath;
                     else
                         return null;
                 }
@@ -204,7 +205,11 @@ namespace GARTARO.FileStore.Core.Controllers
 
                 var filePath = Path.Combine(managerFolder, name);
 
-                File.Copy(document.FilePath, filePath, true);
+                if (!string.Equals(Path.GetFullPath(document.FilePath), Path.GetFullPath(filePath), StringComparison.OrdinalIgnoreCase))
+                    File.Copy(document.FilePath, filePath, true);
+
+                if (oldDocPath != null && !string.Equals(Path.GetFullPath(oldDocPath), Path.GetFullPath(filePath), StringComparison.OrdinalIgnoreCase))
+                    File.Delete(oldDocPath);
 
                 document.FilePath = filePath;
 
