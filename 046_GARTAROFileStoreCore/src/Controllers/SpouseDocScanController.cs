@@ -425,7 +425,7 @@ namespace GARTARO.FileStore.Core.Controllers
                 // Second pass: every old scan is restored from its backup to its original name in
                 // the spouse folder.
                 var destFilePath = Path.Combine(_spouseFolder, docFilename); // файл в файловом хранилище
-                var sourceFilePath = Path.Combine(_tempFolder, docFilename); // оригинальный файл в временной папке
+                var sourceFilePath = Path.Combine(_tempFolder, Path.GetFileName(docFilename)); // оригинальный файл в временной папке
 
                 if (File.Exists(sourceFilePath))
                 {
