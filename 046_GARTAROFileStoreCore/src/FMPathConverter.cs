@@ -50,9 +50,11 @@ namespace GARTARO.FileStore.Core
             if (!System.IO.Path.IsPathRooted(doc.FilePath))
                 return;
 
-            // Replace removes every occurrence of fmPath, not only a leading one. For example
+            // Only a leading fmPath followed by a separator is removed. For example
             // "C:\\F\\a.pdf" with "C:\\F" becomes "a.pdf".
-            doc.FilePath = doc.FilePath.Replace(fmPath, "").TrimStart(System.IO.Path.DirectorySeparatorChar);
+            var prefix = fmPath.TrimEnd(System.IO.Path.DirectorySeparatorChar) + System.IO.Path.DirectorySeparatorChar;
+            if (doc.FilePath.StartsWith(prefix, StringComparison.Ordinal))
+                doc.FilePath = doc.FilePath.Substring(prefix.Length).TrimStart(System.IO.Path.DirectorySeparatorChar);
         }
     }
 }
