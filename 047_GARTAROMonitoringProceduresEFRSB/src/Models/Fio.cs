@@ -40,12 +40,12 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure.Models
             if (!string.IsNullOrEmpty(LastName))
                 str.AppendFormat($"{LastName.Trim()}");
             
-            // A first name of only spaces passes the empty check but Trim leaves nothing, and
-            // Substring then throws.
-            if (!string.IsNullOrEmpty(FirstName))
+            // A first name of only spaces is skipped, since Trim would leave nothing for
+            // Substring.
+            if (!string.IsNullOrWhiteSpace(FirstName))
                 str.Append($" {FirstName.Trim().Substring(0, 1)}.");
             
-            if (!string.IsNullOrEmpty(MiddleName))
+            if (!string.IsNullOrWhiteSpace(MiddleName))
                 str.Append($" {MiddleName.Trim().Substring(0, 1)}.");
 
             return str.ToString();
