@@ -114,30 +114,30 @@ namespace GALRIRIX.KmImport
                         
                         double valRate = (double)((IReference)_valutaRef.GetAttrib("Курс")).GetValue(m_QueryDate);
                         double valFact = (double)((IReference)_valutaRef.GetAttrib("Кратность")).GetValue(m_QueryDate);
-                        bankImp.PriceBalance = _itogi.FDB();
+                        double balance = _itogi.FDB();
 
 
 
-                        bankImp.PriceBalance *= valRate;
+                        balance *= valRate;
 
                         try
                         {
                             // On doubles a zero multiplier gives infinity rather than an
                             // exception, so this catch never runs for that case.
-                            bankImp.PriceBalance /= valFact;
+                            balance /= valFact;
                         }
                         catch { 
                         
                         }
+                        bankImp.PriceBalance += balance;
 
-                        // Skips the plain-rouble assignment below for this account.
+                        // Skips the plain-rouble addition below for this account.
                         continue;
 
                     }
 
-                // Each account row overwrites PriceBalance, so only the last account's balance
-                // remains.
-                bankImp.PriceBalance = _itogi.FDB();
+                // Each account row adds its balance to PriceBalance.
+                bankImp.PriceBalance += _itogi.FDB();
 
             
             } // while
