@@ -73,8 +73,8 @@ namespace GALRIRIX.Economic.Objects.Import.Massa
                 foreach (DataRow r2 in data_group.ItemGroup.Select(criteria_group2, "iscustom ASC, group_id, report_order_by"))
                 {
                     ItemGroupDS.ItemGroupRow row_group2 = (ItemGroupDS.ItemGroupRow)r2;
-                    // The indent is part of the name; group matching by suffix still works because
-                    // EndsWith ignores leading spaces.
+                    // The indent is part of the name; group matching trims it off before comparing
+                    // names.
                     string prefix = new String(' ', 5);
                     l.Add(new UIParameter(prefix + row_group2.name) { Id = row_group2.group_id, Obj = row_group2 });
 
@@ -111,13 +111,12 @@ namespace GALRIRIX.Economic.Objects.Import.Massa
                     // non-null here.
                     if (parser.Name == "Группа")
                     {
-                        // The loop does not stop at a match, so the last group whose name ends
-                        // with the text wins. An empty cell matches every group, so the last group
-                        // in the list is chosen.
+                        // The loop does not stop at a match, so the last group whose trimmed name
+                        // equals the text wins. An empty cell matches no group.
                         for (int j = 0; j < gallGroups.Length; j++)
                         {
                             UIParameter uipar = (UIParameter)gallGroups[j];
-                            if (uipar.Name.EndsWith(txt))
+                            if (txt.Trim().Length > 0 && uipar.Name.Trim() == txt.Trim())
                             {
                                 ((IMassaObject)(m)).Group = gallGroups[j];
                             }
