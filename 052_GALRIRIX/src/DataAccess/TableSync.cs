@@ -280,9 +280,10 @@ namespace DataAccess
         public void SetKeys(string[] keys)
         {
             // Replaces the schema primary key and drops the key index so it is rebuilt with the
-            // new keys. The delete SQL text, if already built, is not rebuilt.
+            // new keys. The delete SQL text is also dropped so it is rebuilt with the new keys.
             this.KeyNames = keys;
             this.KeyIndex = null;
+            this.DeleteSql = null;
         }
         
         public void SaveChanges()
