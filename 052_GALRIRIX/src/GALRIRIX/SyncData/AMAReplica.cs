@@ -128,7 +128,6 @@ namespace GALRIRIX.SyncData
             this.ListTableInfo.Add(new TableInfo("CreditorClaimPawn", "залог '№[number_line] [date_in:d]'", "залоги", Gender.He, new string[][] { new string[] { "prev_id" }, new string[] { "next_id" } }, true));
             // Registry rows are also unique per procedure, contact, queue and part.
             this.ListTableInfo.Add(new TableInfo("CreditorRegistry", "запись о кредиторе в реестре '[Creditor.Name]'", "записи о кредиторе в реестре", Gender.She, new string[][] { new string[] { field_manproc, "contact_id", field_queue, field_part }, new string[] { "prev_id" }, new string[] { "next_id" } }, true));
-            this.ListTableInfo.Add(new TableInfo("CreditorRegistry", "запись о кредиторе в реестре '[Creditor.Name]'", "записи о кредиторе в реестре", Gender.She, new string[][] { new string[] { field_manproc, "contact_id", "prev_id", field_queue, field_part } }, true));
         }
     }
 }
