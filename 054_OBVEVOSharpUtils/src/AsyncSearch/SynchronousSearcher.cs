@@ -58,7 +58,7 @@ namespace OBVEVO.SharpUtils.AsyncSearch
             foreach (var row in _rows)
             {
                 // With no columns given, only the first column of each row is searched.
-                if (m_Columns.Count == 0)
+                if (m_Columns == null || m_Columns.Count == 0)
                 {
                     foreach (var o in FindInColumn(row, 0.ToString(), txt, list))
                     {
@@ -69,9 +69,16 @@ namespace OBVEVO.SharpUtils.AsyncSearch
                 {
                     foreach (var column in m_Columns)
                     {
+                        var before = list.Count;
+                        var found = false;
                         foreach (var o in FindInColumn(row, column, txt, list))
                         {
+                            found = true;
                             yield return o;
+                        }
+                        if (found || list.Count != before)
+                        {
+                            break;
                         }
                     }
                 }
