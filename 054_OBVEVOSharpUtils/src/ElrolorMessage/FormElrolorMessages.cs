@@ -207,7 +207,7 @@ namespace OBVEVO.SharpUtils.ElrolorMessage
 
             // The grid is redrawn after every attempt, including a failed one or one with an empty
             // INN, so it always reflects _dataLoaded.
-            DataLoad(_dataLoaded);
+            DataLoad(_dataLoaded ?? new List<ElrolorMessageRecord>());
         }
 
         /// <summary>
