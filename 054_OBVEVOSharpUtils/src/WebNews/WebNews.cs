@@ -105,7 +105,7 @@ namespace OBVEVO.SharpUtils.WebNews
             reader.ReadStartElement(MESSAGES);
 
             // Читаем информацию по каждому сообщению.
-            while (reader.Read())
+            while (reader.IsStartElement())
                {
                if (reader.LocalName != MESSAGE)
                   {
@@ -135,7 +135,7 @@ namespace OBVEVO.SharpUtils.WebNews
 
             IList imagePaths = new ArrayList();
             // Читаем информацию по каждой картинке.
-            while (reader.Read())
+            while (reader.IsStartElement())
                {
                if (reader.LocalName != IMAGE)
                   {
