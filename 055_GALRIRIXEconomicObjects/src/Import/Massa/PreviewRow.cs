@@ -132,7 +132,7 @@ namespace GALRIRIX.Economic.Objects.Import.Massa
                     {
                         for (int i = 0; i < all_groups.Length; i++)
                         {
-                            if (((UIParameter)all_groups[i]).Name.EndsWith(str))
+                            if (!string.IsNullOrEmpty(str) && ((UIParameter)all_groups[i]).Name.EndsWith(str))
                             {
                                 ((IMassaObject)_item).Group = all_groups[i];
                             }
