@@ -49,11 +49,18 @@ public partial class DigitalServiceForm : Form
     }
 
     /// <summary>
-    /// This is async void, so an exception while starting WebView2 is not caught here.
+    /// This is async void, so an exception while starting WebView2 is caught and logged here.
     /// </summary>
     private async void DigitalService_Load(object sender, EventArgs e)
     {
-        await InitializeWebView2Async();
+        try
+        {
+            await InitializeWebView2Async();
+        }
+        catch (Exception ex)
+        {
+            _log.Error("Ошибка инициализации WebView2", ex);
+        }
     }
 
     /// <summary>
