@@ -227,9 +227,10 @@ namespace MIRENOR.API.Service
                 res.Add(FieldRequired(index, nameof(DeliveryDetails.ADDRESSLINE_RETURN)));
 
             // This check reads the record itself, not the flag. A legal entity with an empty INN
-            // gets the "required" message even for a non-registered mail, which
-            // ValidateDeliveryDetails does not flag.
-            if (recipientDetails.RECIPIENT_TYPE == RecipientType.LegalEntity &&
+            // gets the "required" message only for a registered mail, matching
+            // ValidateDeliveryDetails.
+            if (recipientDetails.MAILCATEGORY == MailCategory.Registered &&
+              recipientDetails.RECIPIENT_TYPE == RecipientType.LegalEntity &&
               string.IsNullOrWhiteSpace(recipientDetails.INN))
                 res.Add($"[{index}] поле {nameof(DeliveryDetails.INN)} обязательно для заполнения для юридического лица.");
             else if (validationResult.HasFlag(DeliveryDetailsNoValidFields.INN))
