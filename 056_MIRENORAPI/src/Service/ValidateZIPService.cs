@@ -22,9 +22,8 @@ namespace MIRENOR.API.Service
 
             if (result == ZIPArchiveValidationErrors.None)
             {
-                // The extract folder is fixed. Files left over from earlier runs, or added by
-                // concurrent runs, would be counted in the same directory.
-                var tempExtractDir = Path.Combine(Path.GetTempPath(), "mirenor_validate");
+                // Each run extracts into its own folder, so files of other runs are not counted.
+                var tempExtractDir = Path.Combine(Path.GetTempPath(), "mirenor_validate", Guid.NewGuid().ToString("N"));
                 Directory.CreateDirectory(tempExtractDir);
                 // Entry names are decoded with the current culture's OEM code page.
                 var zipEncoding = Thread.CurrentThread.CurrentCulture.TextInfo.OEMCodePage;
