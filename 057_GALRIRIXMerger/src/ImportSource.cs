@@ -224,7 +224,7 @@ public class ImportSource : System.Windows.Forms.UserControl, IImportSource	{
 		openFileDialog.FilterIndex = defaultFilterIndex;
 
 		openFileDialog.InitialDirectory = 
-			(txtFilePath.Text == "") ?
+			(txtFilePath.Text == "" || txtFilePath.Text.IndexOfAny( Path.GetInvalidPathChars() ) >= 0) ?
 			Environment.GetFolderPath( Environment.SpecialFolder.Personal ) :
 			Path.GetDirectoryName( txtFilePath.Text );
 		openFileDialog.Title = "Открыть файл";
@@ -249,7 +249,7 @@ public class ImportSource : System.Windows.Forms.UserControl, IImportSource	{
 
 		// Upper-cased so it can be compared with Extension, which the constructor stores
 		// upper-cased.
-		string fileExt = ( txtFilePath.Text == "" ) ? "" : Path.GetExtension( txtFilePath.Text ).TrimStart('.').ToUpper();
+		string fileExt = ( txtFilePath.Text == "" || txtFilePath.Text.IndexOfAny( Path.GetInvalidPathChars() ) >= 0 ) ? "" : Path.GetExtension( txtFilePath.Text ).TrimStart('.').ToUpper();
 
 		foreach( ImportFileTypeSpecification ft in mp_PossibleFileTypes ){
 			FilterString.AppendFormat(
@@ -285,7 +285,7 @@ public class ImportSource : System.Windows.Forms.UserControl, IImportSource	{
 	private void txtFilePath_change(object sender, System.EventArgs e)
 	{
 		// If the extension matches no known type, the current type selection is kept.
-		string fileExt = ( txtFilePath.Text == "" ) ? "" : Path.GetExtension( txtFilePath.Text ).TrimStart('.').ToUpper();
+		string fileExt = ( txtFilePath.Text == "" || txtFilePath.Text.IndexOfAny( Path.GetInvalidPathChars() ) >= 0 ) ? "" : Path.GetExtension( txtFilePath.Text ).TrimStart('.').ToUpper();
 
 		foreach( ImportFileTypeSpecification ft in mp_PossibleFileTypes ){
 			if( fileExt == ft.Extension ){
