@@ -283,7 +283,7 @@ public class PageScriptTests : IDisposable
     /// The creditors' meetings page with the view the section opens (132 AssemblyContentView over the AssemblyController,
     /// made without its constructor, whose registration with the window manager loads WPF) after the program's start
     /// (Program.Configure, the Russian culture): the manager's reception hours open in the page's fields and «Время приёма» saves them as
-    /// typed (9:30, as the view writes it in that culture, as the 09:30 it reads); a data mart the manager cannot reach ("False") offers none of its buttons. (The view's
+    /// typed (09:30, as the view writes it); a data mart the manager cannot reach ("False") offers none of its buttons. (The view's
     /// CheckDatamartConnection reads the current licence first, which no test holds: here it answers as it does when
     /// the authorisation fails.)
     /// </summary>
@@ -310,7 +310,7 @@ public class PageScriptTests : IDisposable
                 state.ContentView = view;
                 using (var page = new PageScript(Page(PathHelper.AssemblyIndex), view))
                 {
-                    Assert.Equal("9:30", page.Run("el('reception').getElementsByTagName('input')[0].value"));
+                    Assert.Equal("09:30", page.Run("el('reception').getElementsByTagName('input')[0].value"));
                     page.Fill("конец", "18:30");
                     page.Press("Время приёма");
 

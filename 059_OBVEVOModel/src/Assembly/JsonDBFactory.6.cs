@@ -152,13 +152,13 @@ namespace OBVEVO.Model.Assembly {
                 ManagerDS.ManagerRow manRow = manData.Manager[0];
                 if (!manRow.Isreception_time_beginNull())
                 {
-                    // ToShortTimeString formats with the current thread culture, not with the
+                    // Formatted with the invariant culture and the
                     // "HH:mm" pattern that SetDefaultReceptionTime parses.
-                    timeBegin = manRow.reception_time_begin.ToShortTimeString();
+                    timeBegin = manRow.reception_time_begin.ToString("HH:mm", CultureInfo.InvariantCulture);
                 }
                 if (!manRow.Isreception_time_endNull())
                 {
-                    timeEnd = manRow.reception_time_end.ToShortTimeString();
+                    timeEnd = manRow.reception_time_end.ToString("HH:mm", CultureInfo.InvariantCulture);
                 }
             }
             IntervalTime result = new IntervalTime();
@@ -327,9 +327,9 @@ namespace OBVEVO.Model.Assembly {
                 Address = address,
                 Passport = new MemberPassport()
                 {
-                    Serial = member.passport_series,
-                    Number = member.passport_number,
-                    GivenBy = member.passport_given
+                    Serial = member.Ispassport_seriesNull() ? "" : member.passport_series,
+                    Number = member.Ispassport_numberNull() ? "" : member.passport_number,
+                    GivenBy = member.Ispassport_givenNull() ? "" : member.passport_given
                 },
                 IsChecked = isChecked,
                 IsRegistred = isRegistered,
