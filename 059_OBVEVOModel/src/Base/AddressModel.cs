@@ -170,9 +170,13 @@ namespace OBVEVO.Model.Base
 				return str2;
 			// Last occurrence of str2. index2 ends up just past it.
 			int index2 = address.LastIndexOf(str2);
+			if (index2 < 0)
+				return ", " + str2;
 			index2 += str2.Length;
 			// находим индекс на последнем числе
 			int num = address.LastIndexOf(str1, index2);
+			if (num < 0 || num + str1.Length > index2)
+				return ", " + str2;
 			num += str1.Length;
 			return address.Substring(num, index2 - num);
 		}
