@@ -171,9 +171,10 @@ namespace OBVEVO.Model.Auction
         public AuctionAdapter(Guid managerProcedureId, string nameAuction) {
             __ManProcId = managerProcedureId;
             __DS = ManagerProcedureBO.GetByManProcId(managerProcedureId); 
-            Json = _managerProcedureRow.json_biddings;
+            if (!_managerProcedureRow.Isjson_biddingsNull())
+                Json = _managerProcedureRow.json_biddings;
             var listAuction = _jssObject.DeserializeObject(Json);
-            if (nameAuction != "") {
+            if (nameAuction != "" && listAuction != null) {
                 foreach(Dictionary<string, object> auction in (IEnumerable<object>) listAuction) {
                     // The match uses Equals on the stored value, so it is exact and
                     // case-sensitive. Every auction object must have a "Наименование" key, or the
