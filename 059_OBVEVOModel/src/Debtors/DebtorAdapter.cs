@@ -30,7 +30,7 @@ namespace OBVEVO.Model.Debtors
 		{
 			deptor = new DeptorDS();
 			deptor.Deptor.AddDeptorRow(DeptorBO.NewDeptorRow(deptor));
-			setModel(_debtorRow.json);
+			setModel(Json);
 		}
 		/// <summary>
 		/// Loads the debtor by id. _debtorRow then reads row 0 of the loaded dataset, so that
@@ -39,12 +39,12 @@ namespace OBVEVO.Model.Debtors
 		public DebtorAdapter(Guid debtorId) : this()
 		{
 			deptor = DeptorBO.GetById(debtorId);
-			setModel(_debtorRow.json);
+			setModel(Json);
 		}
 		public DebtorAdapter(DeptorDS debtorDS) : this()
 		{
 			deptor = debtorDS;
-			setModel(_debtorRow.json);
+			setModel(Json);
 		}
 		/// <summary>
 		/// ImportRow copies the row into a new dataset, so later changes do not reach the caller's
@@ -54,7 +54,7 @@ namespace OBVEVO.Model.Debtors
 		{
 			deptor = new DeptorDS();
 			deptor.Deptor.ImportRow(debtorRow);
-			setModel(_debtorRow.json);
+			setModel(Json);
 		}
 
 		//properties
@@ -100,7 +100,7 @@ namespace OBVEVO.Model.Debtors
 
 		private void setModel(string jsonText)
 		{
-			jsonModel = _ser.Deserialize<DebtorModel>(jsonText);
+			jsonModel = jsonText == null ? null : _ser.Deserialize<DebtorModel>(jsonText);
 		}
 
 		#endregion "private methods"
