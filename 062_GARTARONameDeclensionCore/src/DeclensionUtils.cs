@@ -192,6 +192,7 @@ namespace GARTARO.NameDeclension.Core
 
             /*Обработка слов исключений */
             var words = new List<string>();
+            var sourceText = text;
             // Quoted parts and listed abbreviations become {0}, {1}, … placeholders so the
             // morphology analyser leaves them alone. They are put back after declension in the
             // same order.
@@ -220,31 +221,31 @@ namespace GARTARO.NameDeclension.Core
                     // "о"/"в" themselves.
                     res.Prepositional = s.ПредложныйБезПредлога;
                 }
+                /*Подстановка обратно судов по паттернам из итоговой строки*/
+                if (exceptionPatterns.Any())
+                {
+                    // string.Format turns the analyser output back into text. Any literal brace left
+                    // in the text makes it throw here, and the catch below returns the text as is.
+                    res.Nominative = string.Format(res.Nominative, exceptionPatterns.ToArray());
+                    res.Genitive = string.Format(res.Genitive, exceptionPatterns.ToArray());
+                    res.Dative = string.Format(res.Dative, exceptionPatterns.ToArray());
+                    res.Accusative = string.Format(res.Accusative, exceptionPatterns.ToArray());
+                    res.Ablative = string.Format(res.Ablative, exceptionPatterns.ToArray());
+                    res.Prepositional = string.Format(res.Prepositional, exceptionPatterns.ToArray());
+                }
             }
             catch
             {
                 _log.ErrorFormat("Ошибка при склонении слова \\\"{0}\\\", необходимо дополнить словарь исключений", text);
                 return new Declension<string>()
                 {
-                    Nominative = text,
-                    Genitive = text,
-                    Dative = text,
-                    Accusative = text,
-                    Ablative = text,
-                    Prepositional = text,
+                    Nominative = sourceText,
+                    Genitive = sourceText,
+                    Dative = sourceText,
+                    Accusative = sourceText,
+                    Ablative = sourceText,
+                    Prepositional = sourceText,
                 };
-            }
-            /*Подстановка обратно судов по паттернам из итоговой строки*/
-            if (exceptionPatterns.Any())
-            {
-                // string.Format turns the analyser output back into text. Any literal brace left
-                // in the text would make it throw here, and this step sits outside the try block.
-                res.Nominative = string.Format(res.Nominative, exceptionPatterns.ToArray());
-                res.Genitive = string.Format(res.Genitive, exceptionPatterns.ToArray());
-                res.Dative = string.Format(res.Dative, exceptionPatterns.ToArray());
-                res.Accusative = string.Format(res.Accusative, exceptionPatterns.ToArray());
-                res.Ablative = string.Format(res.Ablative, exceptionPatterns.ToArray());
-                res.Prepositional = string.Format(res.Prepositional, exceptionPatterns.ToArray());
             }
             //На случай незаполненного именительного падежа
             if (string.IsNullOrEmpty(res.Nominative) && words.Count == 0)
@@ -252,12 +253,12 @@ namespace GARTARO.NameDeclension.Core
                 CourtDeclensionController.CourtCorrectionProcessing(res);
                 return new Declension<string>()
                 {
-                    Nominative = text,
-                    Genitive = text,
-                    Dative = text,
-                    Accusative = text,
-                    Ablative = text,
-                    Prepositional = text,
+                    Nominative = sourceText,
+                    Genitive = sourceText,
+                    Dative = sourceText,
+                    Accusative = sourceText,
+                    Ablative = sourceText,
+                    Prepositional = sourceText,
                 };
             }
             else if (words.Count == 0)
@@ -268,12 +269,28 @@ namespace GARTARO.NameDeclension.Core
             //Подстановка обратно измененных слов
             if (words.Count > 0)
             {
-                res.Nominative = string.Format(res.Nominative, words.ToArray());
-                res.Genitive = string.Format(res.Genitive, words.ToArray());
-                res.Dative = string.Format(res.Dative, words.ToArray());
-                res.Accusative = string.Format(res.Accusative, words.ToArray());
-                res.Ablative = string.Format(res.Ablative, words.ToArray());
-                res.Prepositional = string.Format(res.Prepositional, words.ToArray());
+                try
+                {
+                    res.Nominative = string.Format(res.Nominative, words.ToArray());
+                    res.Genitive = string.Format(res.Genitive, words.ToArray());
+                    res.Dative = string.Format(res.Dative, words.ToArray());
+                    res.Accusative = string.Format(res.Accusative, words.ToArray());
+                    res.Ablative = string.Format(res.Ablative, words.ToArray());
+                    res.Prepositional = string.Format(res.Prepositional, words.ToArray());
+                }
+                catch
+                {
+                    _log.ErrorFormat("Ошибка при склонении слова \\\"{0}\\\", необходимо дополнить словарь исключений", text);
+                    return new Declension<string>()
+                    {
+                        Nominative = sourceText,
+                        Genitive = sourceText,
+                        Dative = sourceText,
+                        Accusative = sourceText,
+                        Ablative = sourceText,
+                        Prepositional = sourceText,
+                    };
+                }
             }
             CourtDeclensionController.CourtCorrectionProcessing(res);
             try
@@ -290,12 +307,12 @@ namespace GARTARO.NameDeclension.Core
                 _log.ErrorFormat("Ошибка при склонении слова \\\"{0}\\\", необходимо дополнить словарь исключений", text);
                 return new Declension<string>()
                 {
-                    Nominative = text,
-                    Genitive = text,
-                    Dative = text,
-                    Accusative = text,
-                    Ablative = text,
-                    Prepositional = text,
+                    Nominative = sourceText,
+                    Genitive = sourceText,
+                    Dative = sourceText,
+                    Accusative = sourceText,
+                    Ablative = sourceText,
+                    Prepositional = sourceText,
                 };
             }
             return res;
@@ -378,10 +395,10 @@ namespace GARTARO.NameDeclension.Core
                         continue;
                     }
                 }
-                // Replace substitutes every occurrence, including ones inside other words. For
-                // example, "АС" inside "КРАСНОДАРСКИЙ" would also be replaced, and later matches
-                // are taken from the text as it was before any replacement.
-                text = text.Replace(word, '{' + k.ToString() + '}');
+                // Listed words are substituted only where they stand as whole words, so "АС"
+                // inside "КРАСНОДАРСКИЙ" stays as is; later matches are taken from the text as it
+                // was before any replacement.
+                text = matched ? Regex.Replace(text, @"(?<!\w)" + Regex.Escape(word) + @"(?!\w)", '{' + k.ToString() + '}') : text.Replace(word, '{' + k.ToString() + '}');
                 notChangingWords.Add(word);
                 k++;
             }
