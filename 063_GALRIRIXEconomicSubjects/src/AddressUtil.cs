@@ -76,28 +76,28 @@ namespace GALRIRIX.Economic.Subjects
                     {
                         // This Read moves past the start tag, so the value is taken only when the
                         // text follows immediately.
-                        if (reader.Read() && reader.NodeType == XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == XmlNodeType.Text)
                         {
                             ((IAddressWithoutProvince)adr).ZipCode = reader.Value;
                         }
                     }
                     else if ("Province" == name)
                     {
-                        if (reader.Read() && reader.NodeType == XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == XmlNodeType.Text)
                         {
                             ((IAddressWithCustomProvince)adr).Province = reader.Value;
                         }
                     }
                     else if ("City" == name)
                     {
-                        if (reader.Read() && reader.NodeType == XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == XmlNodeType.Text)
                         {
                             ((IAddressWithoutProvince)adr).City = reader.Value;
                         }
                     }
                     else if ("AddressLine" == name)
                     {
-                        if (reader.Read() && reader.NodeType == XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == XmlNodeType.Text)
                         {
                             ((IAddressWithoutProvince)adr).AddressLine = reader.Value;
                         }
