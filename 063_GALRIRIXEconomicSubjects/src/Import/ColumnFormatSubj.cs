@@ -755,7 +755,8 @@ namespace GALRIRIX.Economic.Subjects.Import
 						// exist.
 						cf = null != cfFmlName ? cfFmlName : cfFirstName;
 						cf.Parsers.Add(ShortNameFormat.Instance);
-						cf.Parsers.Add(NameFormat.Instance);
+						if (null == m_Settings.FindColumnForParser(NameFormat.Instance))
+							cf.Parsers.Add(NameFormat.Instance);
 					}
 				}
 			}
