@@ -46,14 +46,14 @@ namespace GALRIRIX.Economic.Subjects.Import
     }
 
     /// <summary>
-    /// The options are replaced by copies, but ListOptions still holds the objects made in the
-    /// constructor, so after this call the list and the fields no longer refer to the same objects.
+    /// The option values are copied into the objects made in the constructor, so after this call
+    /// the list and the fields still refer to the same objects.
     /// </summary>
     public void Load(Options o)
     {
       base.Load(o);
-      OptUseInitialForDuplicates = o.OptUseInitialForDuplicates.Copy();
-      OptUpdateContragents = o.OptUpdateContragents.Copy();
+      OptUseInitialForDuplicates.Checked = o.OptUseInitialForDuplicates.Checked;
+      OptUpdateContragents.Checked = o.OptUpdateContragents.Checked;
     }
   }
 }
