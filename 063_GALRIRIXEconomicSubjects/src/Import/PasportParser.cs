@@ -25,9 +25,9 @@ namespace GALRIRIX.Economic.Subjects.Import
         /// <returns>Возвращает номер паспорта.</returns>
         public static Match Number(string txt)
         {
-            // Takes the first run of six digits anywhere in the text, so digits written together,
-            // as in "4510123456", give "451012". If nothing matches, Success is false.
-            return Regex.Match(txt, @"(\d{6})");
+            // Takes the first six digits that end a run of digits, so digits written together,
+            // as in "4510123456", give "123456". If nothing matches, Success is false.
+            return Regex.Match(txt, @"(\d{6})(?!\d)");
         }
 
         /// <summary>
