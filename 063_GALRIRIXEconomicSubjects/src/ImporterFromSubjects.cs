@@ -57,7 +57,7 @@ namespace GALRIRIX.Economic.Subjects
                 // Values are copied onto a new item created in the target home, not moved; the
                 // source item stays in its own home.
                 LegalPersonUtil.CopyFromTo(lp_src, res);
-                ImporterResolve.Home.ChangeFields(lp_src);
+                ImporterResolve.Home.ChangeFields(res);
                 // The name is taken from the copy so messages show what was added.
                 name = SubjectUtil.NameForList(res);
                 return res;
@@ -68,7 +68,7 @@ namespace GALRIRIX.Economic.Subjects
                 transaction = ((OBVEVO.Common.CS.BLL.IHome)ImporterResolve.Home).StartTransaction();
                 INaturalPerson res = ((IESHome)ImporterResolve.Home).AddNaturalPerson(transaction);
                 NaturalPersonUtil.CopyFromTo(np_src, res);
-                ImporterResolve.Home.ChangeFields(np_src);
+                ImporterResolve.Home.ChangeFields(res);
                 name = SubjectUtil.NameForList(res);
                 return res;
             }
