@@ -99,6 +99,7 @@ namespace GALRIRIX.Economic.Subjects
             {
                 if (reader.NodeType == System.Xml.XmlNodeType.Element)
                 {
+                    if (reader.IsEmptyElement) continue;
                     // 1С
                     if ("NameTo" == reader.Name)
                     {
