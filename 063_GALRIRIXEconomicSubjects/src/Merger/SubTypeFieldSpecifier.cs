@@ -337,12 +337,20 @@ namespace GALRIRIX.Economic.Subjects.Merger
             else
                 obj = info;
 
-            // A missing value is replaced by IsNull and written back to the parent, so the next
-            // read and a later SetValue see a real object.
+            // A missing value is replaced by IsNull and written back to the parent (or to the list
+            // element), so the next read and a later SetValue see a real object.
             if (obj == null)
             {
-                t.GetProperty(tree.Name).SetValue(o, tree.IsNull, null);
-                obj = t.GetProperty(tree.Name).GetValue(o, null);
+                if (tree.Index != null)
+                {
+                    (info as IList)[(int)tree.Index] = tree.IsNull;
+                    obj = (info as IList)[(int)tree.Index];
+                }
+                else
+                {
+                    t.GetProperty(tree.Name).SetValue(o, tree.IsNull, null);
+                    obj = t.GetProperty(tree.Name).GetValue(o, null);
+                }
             }
             return obj;
         }
@@ -421,12 +429,18 @@ namespace GALRIRIX.Economic.Subjects.Merger
                 if (main_obj != null)
                 {
                     // For a Nullable node, the text is parsed into the type of the current value.
-                    // That value must therefore be non-null, or GetType throws.
-                    if (m_Tree[i].Nullable) 
+                    // If that value is null, IsNull supplies the type.
+                    if (m_Tree[i].Index != null)
+                    {
+                        object item = GetObject(main_obj, m_Tree[i]);
+                        (main_obj.GetType().GetProperty(m_Tree[i].Name).GetValue(main_obj, null) as IList)[(int)m_Tree[i].Index] =
+                            m_Tree[i].Nullable ? ParseString(item.GetType(), txt) : txt;
+                    }
+                    else if (m_Tree[i].Nullable) 
                     {
                         main_obj.GetType().GetProperty(m_Tree[i].Name).SetValue(main_obj, 
-                            ParseString( main_obj.GetType().GetProperty(m_Tree[i].Name).GetValue(main_obj,
-                            null).GetType(), txt), null);
+                            ParseString((main_obj.GetType().GetProperty(m_Tree[i].Name).GetValue(main_obj,
+                            null) ?? m_Tree[i].IsNull).GetType(), txt), null);
                     }
                     else 
                     {
