@@ -149,7 +149,7 @@ namespace GALRIRIX.Economic.Subjects
                 {
                     if ("Note" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             np.Note = reader.Value;
                         }
@@ -157,7 +157,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("FirstName" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             np.FirstName = reader.Value;
                         }
@@ -165,7 +165,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("MiddleName" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             np.MiddleName = reader.Value;
                         }
@@ -173,7 +173,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("LastName" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             np.LastName = reader.Value;
                         }
@@ -198,7 +198,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("Email" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             np.Email = reader.Value;
                         }
@@ -209,7 +209,7 @@ namespace GALRIRIX.Economic.Subjects
                         // The casts assume the record implements the interface for these fields. A
                         // record that lacks it throws InvalidCastException as soon as such a tag
                         // appears.
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             ((IAdditionalDataNaturalPerson)np).BirthPlace = reader.Value;
                         }
@@ -221,7 +221,7 @@ namespace GALRIRIX.Economic.Subjects
                         // A date that fails to parse is ignored and the current value kept.
                         // Parsing uses the current culture, the same culture ToString uses when
                         // writing.
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text && DateTime.TryParse(reader.Value, out dt))
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text && DateTime.TryParse(reader.Value, out dt))
                         {
                             ((IAdditionalDataNaturalPerson)np).BirthDate = dt;
                         }
@@ -229,7 +229,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("INN" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             ((IAdditionalDataNaturalPerson)np).INN = reader.Value;
                         }
@@ -237,7 +237,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("PassportSeries" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             ((IAdditionalDataNaturalPerson)np).Passport.Series = reader.Value;
                         }
@@ -245,7 +245,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("PassportNumber" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             ((IAdditionalDataNaturalPerson)np).Passport.Number = reader.Value;
                         }
@@ -253,7 +253,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("PassportGiven" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             ((IAdditionalDataNaturalPerson)np).Passport.WhoIssued = reader.Value;
                         }
@@ -262,7 +262,7 @@ namespace GALRIRIX.Economic.Subjects
                     if ("PassportDate" == reader.Name)
                     {
                         DateTime dt;
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text && DateTime.TryParse(reader.Value, out dt))
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text && DateTime.TryParse(reader.Value, out dt))
                         {
                             ((IAdditionalDataNaturalPerson)np).Passport.DateOfIssuance = dt;
                         }
@@ -270,7 +270,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("Organization" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             ((IAdditionalDataNaturalPerson)np).Organization = reader.Value;
                         }
@@ -278,7 +278,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("Position" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             ((IAdditionalDataNaturalPerson)np).Position = reader.Value;
                         }
@@ -286,7 +286,7 @@ namespace GALRIRIX.Economic.Subjects
                     else
                     if ("Under" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             ((IAdditionalDataNaturalPerson)np).Chief.DocumentBase = reader.Value;
                         }
@@ -295,7 +295,7 @@ namespace GALRIRIX.Economic.Subjects
                     // если IPhoned, считываем поля Phone
                     if ("Phone" == reader.Name)
                     {
-                        if (reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!reader.IsEmptyElement && reader.Read() && reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             ((IPhoned)np).Phone = reader.Value;
                         }
