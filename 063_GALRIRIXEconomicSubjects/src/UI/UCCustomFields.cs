@@ -155,9 +155,9 @@ namespace GALRIRIX.Economic.Subjects.UI
         {
             if (dgvCustomFields.CurrentRow != null)
             {
-                // A first row with an empty name cell is left in place; any other current row is
-                // removed.
-                if (dgvCustomFields.CurrentRow.Index != 0 || dgvCustomFields.CurrentRow.Cells[0].Value != null)
+                // The new-row placeholder and a first row with an empty name cell are left in
+                // place; any other current row is removed.
+                if (!dgvCustomFields.CurrentRow.IsNewRow && (dgvCustomFields.CurrentRow.Index != 0 || dgvCustomFields.CurrentRow.Cells[0].Value != null))
                 {
                     dgvCustomFields.Rows.Remove(dgvCustomFields.CurrentRow);
                     if (OnChanged != null)
