@@ -94,6 +94,9 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 
 		public void Stop()
 		{
+			if (_cts == null)
+				return;
+
 			try
 			{
 				// Cancel comes before CompleteAdding so that a producer blocked in Add wakes with
@@ -111,11 +114,12 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 			}
 			finally
 			{
-				// Stop must be called only after Start: if it isn't, _cts and _taskQueue are null
-				// and the finally block throws.
+				// The fields are cleared so that a later Stop without a new Start returns early.
 				mainController = null;
 				_taskQueue.Dispose();
 				_cts.Dispose();
+				_taskQueue = null;
+				_cts = null;
 				IsRunning = false;
 			}
 		}
