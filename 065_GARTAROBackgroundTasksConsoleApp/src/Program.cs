@@ -7,9 +7,11 @@ using Newtonsoft.Json;
 using OBVEVO.Domain.BackgroundTasks;
 using System;
 using System.Collections.Generic;
+using System.Collections.Specialized;
 using System.Configuration;
 using System.IO;
 using System.IO.Pipes;
+using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Text;
 using System.Threading;
@@ -122,10 +124,12 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 						return;
 					}
 					// Внедряем в текущую конфигурацию
+					var appSettings = ConfigurationManager.AppSettings;
+					typeof(NameObjectCollectionBase).GetProperty("IsReadOnly", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(appSettings, false, null);
 					foreach (var setting in importedConfig["AppSettings"])
 					{
 						// Обновляем/добавляем настройку в реестр текущего процесса
-						ConfigurationManager.AppSettings.Set(setting.Key, setting.Value);
+						appSettings.Set(setting.Key, setting.Value);
 					}
 
 					Logs<Program>.LogInfo("Импорт настроек прошёл успешно.");
@@ -242,8 +246,7 @@ namespace GARTARO.BackgroundTasks.ConsoleApp
 		}
 
 		/// <summary>
-		/// Dispose calls Stop, which throws through here if the runner was created but never
-		/// started; OnPipeMessage catches and logs it.
+		/// Dispose calls Stop, which returns at once if the runner was created but never started.
 		/// </summary>
 		private static void StopBackgroundRunner()
 		{
