@@ -131,10 +131,10 @@ namespace Classifiers
             }
             else
             {
-                // Host plus path, without scheme or query, for example "host/Login.aspx". It is
+                // Scheme, host and path, without query, for example "https://host/Login.aspx". It is
                 // compared with the step's URL to detect a redirect back to the login page
                 // carrying a ReturnUrl, which resets the step so the login script runs again.
-                string host = eUri.Host + eUri.LocalPath;
+                string host = eUri.GetLeftPart(UriPartial.Path);
                 var query = eUri.Query;
                 if (host == GetUrlForActionAction(caction) && query.ToLower().Contains("returnurl="))
                     caction.Status = ElrolorActionStatus.NonExecuted;
@@ -218,10 +218,11 @@ namespace Classifiers
             if (controller.CurrentActionChain.CurrentAction.Status == ElrolorActionStatus.NonExecuted)                
                 await ProcessStepActionAsync(controller, ScriptTypes.ProcessScript);
 
-            // The chain advances regardless of the script result, so a failed manager info step is
-            // marked ActionError but is still left behind. On the last step the chain stays put
+            // The chain advances only after the script succeeded, so a failed manager info step
+            // stays marked ActionError. On the last step the chain stays put
             // and only the status text is refreshed.
-            GotoNextActionAfterProcess(controller);
+            if (controller.CurrentActionChain.CurrentAction.Status == ElrolorActionStatus.ActionExecuted)
+                GotoNextActionAfterProcess(controller);
         }
 
         private async Task FillDateFormAsync(Uri eUri, ElrolorActionController controller)
