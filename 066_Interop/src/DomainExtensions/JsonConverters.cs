@@ -57,7 +57,7 @@ namespace DomainExtensions
                 if (!string.IsNullOrEmpty(value))
                     value = value.Replace(",", ".");
 
-                if (decimal.TryParse(value, out var result)) return result;
+                if (decimal.TryParse(value, NumberStyles.Number, CultureInfo.InvariantCulture, out var result)) return result;
                 return null;
             }
 
@@ -65,11 +65,9 @@ namespace DomainExtensions
             {
                 if (value != null && CanConvert(value.GetType()))
                 {
-                    // Two decimals with group separators, then dots become commas: 1234567.5 gives
-                    // "1 234 567,50" under a culture with space grouping, while under a
-                    // dot-decimal culture with comma grouping the result is "1,234,567,50", which
-                    // cannot be read back.
-                    var valueStr = $"{value:#,0.00}".Replace(".", ",");
+                    // Two decimals without group separators, formatted invariantly, then the dot
+                    // becomes a comma: 1234567.5 gives "1234567,50" under any culture.
+                    var valueStr = string.Format(CultureInfo.InvariantCulture, "{0:0.00}", value).Replace(".", ",");
                     serializer.Serialize(writer, valueStr);
                 }
                 else
