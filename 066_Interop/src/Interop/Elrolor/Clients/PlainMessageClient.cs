@@ -143,7 +143,7 @@ namespace Interop.Elrolor.Clients
             {
                 return null;
             }
-            else if ((v.Length != l) && (l2 != 0) && (v.Length != l2))
+            else if ((v.Length != l) && ((l2 == 0) || (v.Length != l2)))
             {
                 throw (new System.Exception(string.Format("Запрошены объявления ЕФРСБ для поля {0} некорректной длины", v)));
             }
