@@ -224,10 +224,10 @@ namespace Interop.Elrolor.Controller.CreditorClaim
             // line.
             if (managerAddresFull == string.Empty) managerAddresFull = "________";
 
-            // Person names are declined to the dative case to fit the sentence; other contacts use
+            // Person names are declined to the genitive case to fit the sentence; other contacts use
             // the lastname field as their name.
             var memberName = claimInfo.ContactRow.type_id == DBCommon.GetGuid(DBCommon.ContactType.Person)
-                ? StringUtils.GetTextToPadezh(claimInfo.ContactRow.ContactFullName, Padezh.Dative)
+                ? StringUtils.GetTextToPadezh(claimInfo.ContactRow.ContactFullName, Padezh.Genitive)
                 : claimInfo.ContactRow.lastname;
 
             var occurrenceReasonText = GetOccurrenceReason(claimInfo, "________");
