@@ -506,11 +506,11 @@ namespace Interop.Elrolor.Controller
             decimal sum = 0;
             foreach (CreditorClaimInfo claim in claims)
             {
-                // Parts 3 and 4 are never principal debt. In queues 3, 10, 41 and 50, part 1
+                // Parts 3 and 4 are never principal debt. In queues 3, 10, 41 to 44 and 50, part 1
                 // claims whose commitment is non-voting are moved to sanctions instead.
                 if (claim.Part == 3 || claim.Part == 4)
                     continue;
-                if ((claim.Queue == 3 || claim.Queue == 10 || claim.Queue == 41 || claim.Queue == 50) && claim.Part == 1)
+                if ((claim.Queue == 3 || claim.Queue == 10 || claim.Queue == 41 || claim.Queue == 42 || claim.Queue == 43 || claim.Queue == 44 || claim.Queue == 50) && claim.Part == 1)
                 {
                     if (isCommitmentNonVoting(data, claim.ObligationType))
                         continue;
@@ -702,10 +702,10 @@ namespace Interop.Elrolor.Controller
             using (var form = new FormCustomDialog(Application.ProductName, message, "Продолжить", "Отмена", SystemIcons.Question, 760, 0, showIcon: false, showUnderline: true))
             {
                 form.ShowDialog(owner);
-                // Returns true unless the dialog result is OK1. The caller treats true as "stop",
-                // so a closed or cancelled dialog also reports true, and only OK1 lets generation
-                // go on.
-                return (form.CustomDialogResult != FormCustomDialog.CustomDialogResults.OK1);
+                // Returns true only when the dialog result is OK1. The caller treats true as
+                // "continue", so a closed or cancelled dialog reports false, and only OK1 lets
+                // generation go on.
+                return (form.CustomDialogResult == FormCustomDialog.CustomDialogResults.OK1);
             }
         }
     }
