@@ -172,8 +172,8 @@ namespace Interop.Elrolor.Controller.Subsidiary
                 string country = contactAddress != null ? StringUtils.GetFullAddress(contactAddress.PostIndex, contactAddress.Region, contactAddress.City, contactAddress.AAddress) : "";
 
                 // The fact address is used only when the postal one is missing or gives an empty
-                // text; AddressFact is read without a null check here.
-                if (string.IsNullOrEmpty(country))
+                // text, and only if AddressFact is present.
+                if (string.IsNullOrEmpty(country) && contact.AddressFact != null)
                 {
                     var contactAddressFact = contact.AddressFact;
                     country = StringUtils.GetFullAddress(contactAddressFact.PostIndex, contactAddressFact.Region, contactAddressFact.City, contactAddressFact.AAddress);
@@ -258,9 +258,9 @@ namespace Interop.Elrolor.Controller.Subsidiary
                 if (string.IsNullOrEmpty(country))
                 {
                     var contactAddressFact = contact.AddressFact;
-                    // AddressFact is read without a null check when the postal country is empty,
-                    // unlike the branch for persons.
-                    country = contactAddressFact.Country;
+                    // AddressFact may be missing when the postal country is empty, as in the
+                    // branch for persons.
+                    country = contactAddressFact != null ? contactAddressFact.Country : "";
                 }
 
                 if (string.IsNullOrEmpty(country))
@@ -354,7 +354,7 @@ namespace Interop.Elrolor.Controller.Subsidiary
                 if (string.IsNullOrEmpty(country))
                 {
                     var contactAddressFact = contact.AddressFact;
-                    country = contactAddressFact.Country;
+                    country = contactAddressFact != null ? contactAddressFact.Country : "";
                 }
 
                 if (string.IsNullOrEmpty(country))
