@@ -486,16 +486,16 @@ namespace OBVEVO.Search
             {
                 string content = string.Empty;
 
+                // Office lock files named "~$…" are skipped by raising the not-found code,
+                // which the outer catch swallows.
+                if (Regex.IsMatch(doc.File.Name, @"\~\$.+.docx?", RegexOptions.IgnoreCase))
+                    throw new Exception(_NO_FILE_);
+
+                if (Regex.IsMatch(doc.File.Name, @"\~\$.+.xlsx?", RegexOptions.IgnoreCase))
+                    throw new Exception(_NO_FILE_);
+
                 try
                 {
-                    // Office lock files named "~$…" are skipped by raising the not-found code,
-                    // which the outer catch swallows.
-                    if (Regex.IsMatch(doc.File.Name, @"\~\$.+.docx?", RegexOptions.IgnoreCase))
-                        throw new Exception(_NO_FILE_);
-
-                    if (Regex.IsMatch(doc.File.Name, @"\~\$.+.xlsx?", RegexOptions.IgnoreCase))
-                        throw new Exception(_NO_FILE_);
-
                     if (FilterReader.IsReadDoc(doc.File.Extension))
                     {
                         using (var reader = new FilterReader(doc.File.FullName, doc.File.Extension))
