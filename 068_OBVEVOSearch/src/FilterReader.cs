@@ -82,8 +82,10 @@ namespace OBVEVO.Search
                         if (hr == FilterReturnCode.FILTER_E_END_OF_CHUNKS)
                             eofReported++;
 
-                        // End is set only on the second end-of-chunks report within this call.
-                        if (eofReported > 1)
+                        // End is set on the second end-of-chunks report within this call, or on any other
+                        // error but an embedding or link without a filter, which only skips that chunk.
+                        if (eofReported > 1 || (hr != FilterReturnCode.S_OK && hr != FilterReturnCode.FILTER_E_END_OF_CHUNKS
+                            && hr != FilterReturnCode.FILTER_E_EMBEDDING_UNAVAILABLE && hr != FilterReturnCode.FILTER_E_LINK_UNAVAILABLE))
                             this.hitEnd = true;
                     }
 
@@ -121,7 +123,7 @@ namespace OBVEVO.Search
                             readBytes += copyCount;
                         }
                         // This chunk is exhausted, so the next pass fetches a new chunk.
-                        if (hr == FilterReturnCode.FILTER_S_LAST_TEXT || hr == FilterReturnCode.FILTER_E_NO_MORE_TEXT)
+                        if (hr != FilterReturnCode.S_OK)
                             this.textSegmentAvailable = false;
                     }
                 }
