@@ -216,7 +216,7 @@ namespace OBVEVO.Search
             _log.DebugFormat("Search count docs {0}", resFileText == null ? 0 : resFileText.Count);
             _log.DebugFormat("Search times: {0} ({1})", timeQuery - dtStart, query);
             DateTime timeCreateStart = DateTime.Now;
-            var res = CreateResultGroups(resFileText.Concat(resObject).ToList(), resultGroup);
+            var res = CreateResultGroups((resFileText ?? new List<ISearchResult>()).Concat(resObject ?? new List<ISearchResult>()).ToList(), resultGroup);
             DateTime timeCreate = DateTime.Now;
             _log.DebugFormat("Create results: {0}", timeCreate - timeCreateStart);
             return res;
