@@ -25,6 +25,10 @@ namespace OBVEVO.Search
         [DllImport("shell32.dll", EntryPoint = "ExtractAssociatedIcon")]
         static extern IntPtr ExtractAssociatedIcon(IntPtr hInst, StringBuilder lpIconPath, out ushort lpiIcon);
 
+        [DllImport("user32.dll", SetLastError = true)]
+        [return: MarshalAs(UnmanagedType.Bool)]
+        static extern bool DestroyIcon(IntPtr hIcon);
+
         /// <summary>
         /// The backslash is not listed because ReplaceSpecials doubles it first; adding it here
         /// would escape the escapes.
@@ -70,13 +74,21 @@ namespace OBVEVO.Search
 
                 IntPtr _SmallIconHandle = ExtractAssociatedIcon(IntPtr.Zero, shortPath, out iconIndex);
 
-                // Disposing the Icon frees the handle once the BitmapSource copy exists.
-                using (var icon = Icon.FromHandle(_SmallIconHandle))
+                // The Icon does not own the handle, so it is destroyed once the BitmapSource copy exists.
+                try
                 {
-                    result = System.Windows.Interop.Imaging.CreateBitmapSourceFromHIcon(
-                        icon.Handle,
-                        new Int32Rect(0, 0, icon.Width, icon.Height),
-                        BitmapSizeOptions.FromEmptyOptions());
+                    using (var icon = Icon.FromHandle(_SmallIconHandle))
+                    {
+                        result = System.Windows.Interop.Imaging.CreateBitmapSourceFromHIcon(
+                            icon.Handle,
+                            new Int32Rect(0, 0, icon.Width, icon.Height),
+                            BitmapSizeOptions.FromEmptyOptions());
+                    }
+                }
+                finally
+                {
+                    if (_SmallIconHandle != IntPtr.Zero)
+                        DestroyIcon(_SmallIconHandle);
                 }
             }
 
