@@ -108,7 +108,7 @@ namespace GARTARO.FileStore.Forms
             // Each argument is turned into a string and wrapped in single quotes. For example,
             // ("window.externalObj.success", id, true) becomes window.externalObj.success('id',
             // 'True');. Callers must escape backslashes themselves.
-            string argsString = $"'{string.Join("', '", args.Select(t => t.ToString()))}'";
+            string argsString = $"'{string.Join("', '", args.Select(t => t.ToString().Replace("'", "\\'").Replace("\r", "\\r").Replace("\n", "\\n")))}'";
             string _script = string.Format("{0}({1});", script, argsString);
             if (ucWebView2Container1.IsHandleCreated)
                 ucWebView2Container1.InvokeScript(_script);
