@@ -133,7 +133,8 @@ namespace GARTARO.FileStore.Forms
                 Func<string> func = () => _docAdder.SelectDocument(this);
                 // The chosen path is escaped before going to the page; a failure here reaches the
                 // page as fail with the given message.
-                return Uri.EscapeUriString((string)Invoke(func));
+                var path = (string)Invoke(func);
+                return path == null ? null : Uri.EscapeUriString(path);
             }).ContinueWith(t => SendResponseToBrowser(taskId, t, "Произошла ошибка при выборе документа."));
 
             return taskId.ToString();
@@ -171,10 +172,13 @@ namespace GARTARO.FileStore.Forms
                         return;
                     }
 
-                    // The continuation has no scheduler, so DialogResult and Close run on a pool
-                    // thread rather than through Invoke.
-                    DialogResult = DialogResult.OK;
-                    Close();
+                    // The continuation has no scheduler, so DialogResult and Close are marshalled
+                    // to the UI thread through Invoke.
+                    Invoke(new Action(() =>
+                    {
+                        DialogResult = DialogResult.OK;
+                        Close();
+                    }));
                 });
 
             return taskId.ToString();
