@@ -127,6 +127,11 @@ namespace GARTARO.FileStore.Forms
             var form = View as Form;
             if (form != null)
             {
+                if (form.InvokeRequired)
+                {
+                    form.Invoke(new Action(EnableForm));
+                    return;
+                }
                 form.Cursor = Cursors.Default;
                 form.Enabled = true;
             }
