@@ -77,7 +77,7 @@ namespace GALRIRIX.ReportLib
 
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            return Parameter == null ? 0 : Parameter.GetHashCode();
         }
 
         public override bool Equals(object obj)
