@@ -153,6 +153,13 @@ namespace GALRIRIX.ReportLib
 		protected void _UpdateControls()
 		{
 			caption.Text = _document.Name.Trim();
+			if (_widgets != null)
+			{
+				foreach (IElementWidget old in _widgets.Values)
+				{
+					((UserControl) old).Dispose();
+				}
+			}
 			_widgets = new Hashtable();
 			this.SuspendLayout();
 			panel.Size = new Size(panel.Size.Width, 0);
