@@ -149,6 +149,7 @@ namespace GALRIRIX.ReportLib
             DocumentMetaInfo meta = GetMetaInfo(documentId);
             
             /// открываем файл с информацией о документе 
+            if (meta.Form != null && meta.Form.Length > 0)
             foreach (string elemId in GetDocumentElementKeys(documentId, meta.Form))
             {
                 meta.AddElementId(elemId);
