@@ -59,10 +59,14 @@ namespace GALRIRIX.ReportLib
 		protected string GetBaseName(IElement elem, string prefix)
 		{
 			// "APP.ORDER.ITEM" gives "ORDER.ITEM". If the prefix does not start with AppPrefix
-			// plus a dot, as when AppPrefix is empty, only elem.Name is returned.
+			// plus a dot, only elem.Name is returned. When AppPrefix is empty the whole prefix is returned.
 			string result = elem.Name;
 			string pfx = Config.TheInstance.AppPrefix + ".";
-			if (prefix.StartsWith(pfx))
+			if (Config.TheInstance.AppPrefix == string.Empty)
+			{
+				result = prefix;
+			}
+			else if (prefix.StartsWith(pfx))
 			{
 				result = prefix.Substring(pfx.Length, prefix.Length - pfx.Length);
 			}
