@@ -334,7 +334,8 @@ namespace GALRIRIX.ReportLib
 				if (_excelApp != null)
 				{
 					// Marked as saved so that Quit does not show a save prompt.
-					_excelApp.ActiveWorkbook.Saved = true;
+					if (_excelApp.ActiveWorkbook != null)
+						_excelApp.ActiveWorkbook.Saved = true;
 					_excelApp.Quit();
 					Disjoin();
 				}
