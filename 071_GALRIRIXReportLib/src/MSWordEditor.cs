@@ -129,7 +129,8 @@ namespace GALRIRIX.ReportLib
         public void OpenDoc(string template, string content, string caption,string dstFileName)
         {
             _log.DebugFormat("Openning of document teplate '{0}' content '{1}'", template, content);
-            _CreateWordApp(true);
+            if (_wordApp == null)
+                _CreateWordApp(true);
             // An empty dstFileName means a generated temporary name is used. Any existing file at
             // the target is deleted first, because File.Copy does not overwrite.
             string tmpFile = dstFileName != string.Empty ? dstFileName : Document._GenTmpName("doc", "doc");
@@ -802,9 +803,9 @@ namespace GALRIRIX.ReportLib
                     _log.DebugFormat("Inserting file {0}...", tpl);
                     if (!File.Exists(tpl))
                     {
-                        // A missing template file stops processing of all remaining file fields.
-                        // The finally block still deletes the current field.
-                        return;
+                        // A missing template file skips only this field; the remaining file fields
+                        // are still processed. The finally block still deletes the current field.
+                        continue;
                     }
                     string tempTemplate = Document._GenTmpName("html", "html");
                     ReportLib.Document.GenerateHTML(tempTemplate, tpl, xmldom);
