@@ -244,6 +244,10 @@ namespace GALRIRIX.ReportLib.OfficeAddin
                     count++;
                 }
             }
+            while (count > 0 && _word.ActiveDocument.Bookmarks.Exists(name + count.ToString()))
+            {
+                count++;
+            }
             return count == 0 ? name : name + count.ToString();
         }
 
