@@ -31,6 +31,11 @@ namespace GALRIRIX.ReportLib.OfficeAddin
         /// </summary>
         private static BaseWordController m_Controller;
 
+        /// <summary>
+        /// Keeps the combo wrappers alive so that their Change handlers stay attached.
+        /// </summary>
+        private static ArrayList m_Combos = new ArrayList();
+
         private ToolBarHelper()
         {
 
@@ -120,8 +125,9 @@ namespace GALRIRIX.ReportLib.OfficeAddin
                         }
                         btn.OnAction = PluginConfig.TheInstance.OnAction;
                         btn.BeginGroup = a.BeginGroup;
-                        // On a rebuild the button is reused and the handler is added again, so the
-                        // same click can reach the controller more than once.
+                        // On a rebuild the button is reused, so the handler is removed before it
+                        // is added again and a click reaches the controller once.
+                        btn.Click -= m_Controller.Click;
                         btn.Click += m_Controller.Click;
                         if (!buttons.ContainsKey(a.Command))
                         {
@@ -144,6 +150,7 @@ namespace GALRIRIX.ReportLib.OfficeAddin
                         }
                         btn2.OnAction = PluginConfig.TheInstance.OnAction;
                         btn2.BeginGroup = a.BeginGroup;
+                        btn2.Click -= m_Controller.Click;
                         btn2.Click += m_Controller.Click;
                         if (!buttons.ContainsKey(a.Command))
                         {
@@ -161,6 +168,7 @@ namespace GALRIRIX.ReportLib.OfficeAddin
                         btn3.Caption = a.Title;
                         btn3.OnAction = PluginConfig.TheInstance.OnAction;
                         btn3.BeginGroup = a.BeginGroup;
+                        btn3.Click -= m_Controller.Click;
                         btn3.Click += m_Controller.Click;
                         if (!buttons.ContainsKey(a.Command))
                         {
@@ -187,7 +195,12 @@ namespace GALRIRIX.ReportLib.OfficeAddin
                         combo.BeginGroup = a.BeginGroup;
                         // Change calls the controller, which treats the selected text as a command
                         // name, so item titles have to be valid commands.
+                        combo.Change -= m_Controller.Change;
                         combo.Change += m_Controller.Change;
+                        if (!m_Combos.Contains(combo))
+                        {
+                            m_Combos.Add(combo);
+                        }
                         combo.DropDownWidth = 150;
                         combo.Width = 250;
                         break;
@@ -250,6 +263,7 @@ namespace GALRIRIX.ReportLib.OfficeAddin
                         }
                         btn.OnAction = PluginConfig.TheInstance.OnAction;
                         btn.BeginGroup = a.BeginGroup;
+                        btn.Click -= m_Controller.Click;
                         btn.Click += m_Controller.Click;
                         if (!buttons.ContainsKey(a.Command))
                         {
@@ -272,6 +286,7 @@ namespace GALRIRIX.ReportLib.OfficeAddin
                         }
                         btn2.OnAction = PluginConfig.TheInstance.OnAction;
                         btn2.BeginGroup = a.BeginGroup;
+                        btn2.Click -= m_Controller.Click;
                         btn2.Click += m_Controller.Click;
                         if (!buttons.ContainsKey(a.Command))
                         {
@@ -289,6 +304,7 @@ namespace GALRIRIX.ReportLib.OfficeAddin
                         btn3.Caption = a.Title;
                         btn3.OnAction = PluginConfig.TheInstance.OnAction;
                         btn3.BeginGroup = a.BeginGroup;
+                        btn3.Click -= m_Controller.Click;
                         btn3.Click += m_Controller.Click;
                         if (!buttons.ContainsKey(a.Command))
                         {
@@ -309,7 +325,12 @@ namespace GALRIRIX.ReportLib.OfficeAddin
                         combo.Tag = a.Command;
                         combo.Caption = a.Title;
                         combo.BeginGroup = a.BeginGroup;
+                        combo.Change -= m_Controller.Change;
                         combo.Change += m_Controller.Change;
+                        if (!m_Combos.Contains(combo))
+                        {
+                            m_Combos.Add(combo);
+                        }
                         combo.DropDownWidth = 150;
                         combo.Width = 250;
                         break;
@@ -326,6 +347,7 @@ namespace GALRIRIX.ReportLib.OfficeAddin
                         btn4.Caption = a.Title;
                         btn4.OnAction = PluginConfig.TheInstance.OnAction;
                         btn4.BeginGroup = a.BeginGroup;
+                        btn4.Click -= m_Controller.Click;
                         btn4.Click += m_Controller.Click;
                         if (!buttons.ContainsKey(a.Command))
                         {
