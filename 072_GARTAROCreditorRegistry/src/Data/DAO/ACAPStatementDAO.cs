@@ -587,7 +587,7 @@ WHERE manproc_id = @manproc_id";
 UPDATE EfrsbDemand SET
   date_need_occurrence = @date_need_occurrence,
   date_estimated = @date_estimated
-WHERE item_id = @item_id AND @manproc_id = @manproc_id";
+WHERE item_id = @item_id AND manager_procedure_id = @manproc_id";
 
 			try
 			{
