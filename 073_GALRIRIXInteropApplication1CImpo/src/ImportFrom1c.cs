@@ -245,9 +245,9 @@ namespace GALRIRIX.Interop.Application1C.Import
 				log.DebugFormat("Can't import  close:{0}.", MsgErrThisClosed);
 				throw new ApplicationException(MsgErrThisClosed);
 			}
-			// From READY, shutdown is cooperative through the null task. Otherwise the thread is
-			// suspended while the state and the task's Interrupt flag are set, so the worker sees
-			// both together.
+			// From READY, shutdown is cooperative through the null task. Otherwise the state and the
+			// task's Interrupt flag are set and go wakes the worker, which checks the state under
+			// syncobject before each transition.
 			switch( _state )
 			{
 				///закрытие процесса из состояния ожидания
@@ -258,13 +258,12 @@ namespace GALRIRIX.Interop.Application1C.Import
 					break;
 				default:
 					log.Debug("Import close: state is Import, set state INTERRUPTED");
-					CurrentThread.Suspend();
 					_state = ImportState.INTERRUPTED;
 					///если есть задача она будет прервана
 					if( _task != null )
 						_task.Interrupt = IsInterrupted;
 					log.Debug("Import close: waiting closed");
-					CurrentThread.Resume();
+					go.Set();
 					///ждем готовности процесса и закрываем его
 					WaitReady();
 					break;
@@ -321,13 +320,16 @@ namespace GALRIRIX.Interop.Application1C.Import
 			{
 				try
 				{
-					if( IsInterrupted )
+					lock( syncobject )
 					{
-						log.Debug( "Import: thread interrupted" );
-						break;
+						if( _importstate == ImportState.INTERRUPTED )
+						{
+							log.Debug( "Import: thread interrupted" );
+							break;
+						}
+						// READY is stored before ready.Set so a woken caller already sees READY.
+						_importstate = ImportState.READY;
 					}
-					// READY is stored before ready.Set so a woken caller already sees READY.
-					_state = ImportState.READY;
 					ready.Set();
 					log.Debug( "Import: ready importing." );
 					log.Debug( "Import: waiting Go." );
@@ -338,7 +340,15 @@ namespace GALRIRIX.Interop.Application1C.Import
 						break;
 					}
 					go.WaitOne();
-					_state = ImportState.IMPORT;
+					lock( syncobject )
+					{
+						if( _importstate == ImportState.INTERRUPTED )
+						{
+							log.Debug( "Import: thread interrupted" );
+							break;
+						}
+						_importstate = ImportState.IMPORT;
+					}
 					log.Debug( "Import: Go" );
 					//какое то остановочка - нет работы или задачи не переданы - выходим!
 					if( _task == null )
