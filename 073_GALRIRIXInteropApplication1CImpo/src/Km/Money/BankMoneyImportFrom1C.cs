@@ -93,8 +93,8 @@ namespace GALRIRIX.Interop.Application1C.Import.Km.Money
 					///- перебор счетов бух учета
 
 					_itogi.SelectAccounts();
-					// Each account row overwrites PriceBalance, so the item keeps the value from
-					// the last row.
+					// Each account row adds to PriceBalance, so the item keeps the total of all
+					// rows.
 					while(_itogi.GetAccount())
 					{
 						if( _itogi.SelectCurrencies() && _itogi.GetCurrency())
@@ -115,22 +115,23 @@ namespace GALRIRIX.Interop.Application1C.Import.Km.Money
 
 							// Conversion is balance × rate / multiplicity. For example, 1000 ×
 							// 75.5 / 1 = 75500, or 1000 × 40 / 100 = 400.
-							Kmitem.PriceBalance = _itogi.FDB();
-							Kmitem.PriceBalance = Kmitem.PriceBalance * course; ;
+							double balance = _itogi.FDB();
+							balance = balance * course; ;
 							
 							try
 							{
-								Kmitem.PriceBalance = Kmitem.PriceBalance / multiplicity; 
+								balance = balance / multiplicity; 
 							}
 							catch (Exception ee)
 							{
 							    log.Error(ee.Message, ee);
 							}
+							Kmitem.PriceBalance += balance;
 						}
 						else
 						{
 							///если нет
-							Kmitem.PriceBalance = _itogi.FDB();
+							Kmitem.PriceBalance += _itogi.FDB();
 						}
 
 					}
