@@ -27,8 +27,8 @@ namespace OBVEVO.Domain.Procedures
             }
 
             /// <summary>
-            /// Any text that does not match "dd.MM.yyyy" exactly, null included, becomes null
-            /// rather than raising an error.
+            /// Any text that does not match "dd.MM.yyyy" exactly, null included, becomes null, or
+            /// DateTime.MinValue for a non-nullable target, rather than raising an error.
             /// </summary>
             public override object ReadJson(JsonReader reader, Type objectType, object existingValue, JsonSerializer serializer)
             {
@@ -39,6 +39,10 @@ namespace OBVEVO.Domain.Procedures
                     return result.Date;
                 }
 
+                if (objectType == typeof(DateTime))
+                {
+                    return DateTime.MinValue;
+                }
                 return null;
             }
 
