@@ -31,11 +31,15 @@ namespace OBVEVO.Domain.Procedures
             public override object ReadJson(JsonReader reader, Type objectType, object existingValue, JsonSerializer serializer)
             {
                 // Only the exact "dd.MM.yyyy" form is accepted; anything else, including a null
-                // token, gives null. For the non-nullable ProcedureContinueDate that null cannot
-                // be assigned to a DateTime.
+                // token, gives null, or DateTime.MinValue for the non-nullable
+                // ProcedureContinueDate.
                 if (DateTime.TryParseExact(reader.Value?.ToString(), "dd.MM.yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, out var dt))
                 {
                     return dt.Date;
+                }
+                if (objectType == typeof(DateTime))
+                {
+                    return DateTime.MinValue;
                 }
                 return null;
             }
