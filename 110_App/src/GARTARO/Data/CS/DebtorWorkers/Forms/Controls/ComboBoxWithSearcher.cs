@@ -75,8 +75,12 @@ namespace GARTARO.Data.CS.DebtorWorkers.Forms.Controls
         protected override void OnPreviewTextInput(TextCompositionEventArgs e)
         {
             // Text does not yet include the typed character during preview input, so it is
-            // appended to search on the value the user is about to see.
-            var searchKey = Text + e.Text;
+            // inserted at the caret in place of any selection to search on the value the user is
+            // about to see.
+            var box = TextBox;
+            var searchKey = box != null
+                ? box.Text.Remove(box.SelectionStart, box.SelectionLength).Insert(box.SelectionStart, e.Text)
+                : Text + e.Text;
             IsDropDownOpen = true;
             GetItems(searchKey);
         }
