@@ -616,7 +616,8 @@ namespace App.DebtDialogs
             try
             {
                 // Nothing is sent when the run was cancelled or the form is closing.
-                if (!e.Cancelled && !analyticsWorker.CancellationPending)
+                var worker = (BackgroundWorker)sender;
+                if (!e.Cancelled && !worker.CancellationPending && !(analyticsWorker != null && analyticsWorker.CancellationPending))
                 {
                     var args = (LoadResult)e.Result;
 
@@ -624,8 +625,7 @@ namespace App.DebtDialogs
                     updateCallback(args.Id, args.Data);
 
                     // The handler is detached after a successful delivery.
-                    if (analyticsWorker != null)
-                        analyticsWorker.RunWorkerCompleted -= this.OnAnalyticsCompleted;
+                    worker.RunWorkerCompleted -= this.OnAnalyticsCompleted;
                 }
             }
             catch (Exception ex)
@@ -981,6 +981,7 @@ namespace App.DebtDialogs
             // Balance takes medMax["recLongH"] and CreatedDate takes medMax["medMinH"].
             UpDetaData.Balance = Convert.ToDouble(medMax["recLongH"]);
             UpDetaData.CreatedDate = Convert.ToDateTime(medMax["medMinH"]);
+            this.SaveChanges((DebtorsDataSet)UpDetaData.Table.DataSet, UpDetaData);
         }
 
         public void SetFormatFont(string param)
