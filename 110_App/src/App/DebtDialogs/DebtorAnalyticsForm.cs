@@ -232,7 +232,7 @@ namespace App.DebtDialogs
         private void SendAnalytics(DebitorAnalyticsRequest request)
         {
             // Nothing is sent unless the debtor has an Ogrn.
-            if (request.Debtor == null ||
+            if (request == null || request.Debtor == null ||
                 string.IsNullOrEmpty(request.Debtor.Ogrn))
             {
                 return;
