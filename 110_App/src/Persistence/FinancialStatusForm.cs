@@ -251,9 +251,11 @@ namespace Persistence
             }
             // The handlers are detached even after a failure, so the worker and this form do not
             // keep references to each other.
-            worker.DoWork -= WorkerDoWork;
-            worker.RunWorkerCompleted -= WorkerCompleted;
-            worker = null;
+            var completed = (BackgroundWorker)sender;
+            completed.DoWork -= WorkerDoWork;
+            completed.RunWorkerCompleted -= WorkerCompleted;
+            if (worker == completed)
+                worker = null;
         }
 
         /// <summary>
@@ -359,6 +361,7 @@ namespace Persistence
             this.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent;
             this.Text = StringTable.CYV();
             this.Load += new System.EventHandler(this.FormLoaded);
+            this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.FormClosingHandler);
             this.ResumeLayout(false);
         }
         #endregion
