@@ -158,14 +158,16 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 
         private void btnPretenzion_Click(object sender, EventArgs e)
         {
-            // The claim template differs for individuals and organisations. The code expects at
-            // least one action document for the procedure, because it reads item [0] directly.
+            // The claim template differs for individuals and organisations. Item [0] is read, so
+            // nothing is opened when no action document of that template exists for the procedure.
             Guid templateCls = new Guid("{000027AF-0000-0000-0000-000000000000}");
 
             if( this._isPhysical)
               templateCls = new Guid("{000028AF-0000-0000-0000-000000000000}");
 
             ActionDocumentDS dt = ActionDocumentBO.GetByDocumentAndProcedure(_procedureId, templateCls);
+            if (dt.ActionDocument.Count == 0)
+                return;
             this._debtorDebtBridge.OpenDocumentForm(templateCls, dt.ActionDocument[0].action_id, _manProcId,this, _debitorDebtId);
         }
 
