@@ -204,6 +204,8 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             // Finds the action document for this procedure and template. The first row supplies
             // the action id passed to the document form.
             var actionDocumentDS = ActionDocumentBO.GetByDocumentAndProcedure(_procedureId, documentBlankId);
+            if (actionDocumentDS.ActionDocument.Count == 0)
+                return;
 
             // The template opens with this dialog as its owner and is tied to the current
             // receivable.
@@ -278,6 +280,8 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             }
 
             var actionDocumentDS = ActionDocumentBO.GetByDocumentAndProcedure(_procedureId, documentBlankId);
+            if (actionDocumentDS.ActionDocument.Count == 0)
+                return;
 
             _debtorDebtBridge.OpenDocumentForm(documentBlankId,
                                                actionDocumentDS.ActionDocument[0].action_id,
