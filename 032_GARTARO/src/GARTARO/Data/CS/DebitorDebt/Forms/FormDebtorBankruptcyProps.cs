@@ -194,6 +194,8 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 
 			// Uses the first action document found for this procedure and document kind.
 			ActionDocumentDS actionDocumentDS = ActionDocumentBO.GetByDocumentAndProcedure(_procedureId, docKind);
+			if (actionDocumentDS.ActionDocument.Count == 0)
+				return;
 			_debtorDebtBridge.OpenDocumentForm(docKind, actionDocumentDS.ActionDocument[0].action_id, _manProcId, this, _debitorDebtId);
 		}
 
@@ -205,6 +207,8 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 				docKind = Guid.Parse("{00002958-0000-0000-0000-000000000000}");
 			
 			var actionDocumentDS = ActionDocumentBO.GetByDocumentAndProcedure(_procedureId, docKind);
+			if (actionDocumentDS.ActionDocument.Count == 0)
+				return;
 			_debtorDebtBridge.OpenDocumentForm(docKind, actionDocumentDS.ActionDocument[0].action_id, _manProcId, this, _debitorDebtId);
 		}
 
