@@ -116,8 +116,9 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             }
             // driver Открытие документа для редактирования из списка документов по идентификатору документа и процедуры
             ActionDocumentDS actionDocumentDS = ActionDocumentBO.GetByDocumentAndProcedure(procedureId, DocumentCourtDeclarationId);
-            // The first document found for the procedure is used; if none exists, indexing row 0
-            // throws.
+            // The first document found for the procedure is used; if none exists, nothing opens.
+            if (actionDocumentDS.ActionDocument.Count == 0)
+                return;
             debtorDebtBridge.OpenDocumentForm(DocumentCourtDeclarationId, actionDocumentDS.ActionDocument[0].action_id, manProcId, this, debitorDebtId);
         }
 
