@@ -89,7 +89,9 @@ namespace App.Reports
 				Directory.CreateDirectory(source.GetExportPath());
 				workbook.SaveAs(Path.Combine(source.GetExportPath(), source.GetExportName()), Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, XlSaveAsAccessMode.xlNoChange, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 				workbook.Close(Type.Missing, Type.Missing, Type.Missing);
+				workbook = null;
 				application.Quit();
+				application = null;
 				ReportProgress(StringTable.EHH(), 100);
 				Process.Start(Path.Combine(source.GetExportPath(), source.GetExportName()));
 				Progress.A(Priority.Level4);
@@ -122,7 +124,17 @@ namespace App.Reports
 			finally
 			{
 				worksheet = null;
+				if (workbook != null)
+				{
+					try { workbook.Close(false, Type.Missing, Type.Missing); }
+					catch (COMException) { }
+				}
 				workbook = null;
+				if (application != null)
+				{
+					try { application.Quit(); }
+					catch (COMException) { }
+				}
 				application = null;
 			}
 		}
