@@ -112,7 +112,9 @@ namespace GARTARO.Data.CS.Documents.RussianPostExcel
                 // The workbook is closed and Excel quit before the dialog, so the user is not kept
                 // waiting on Excel.
                 workBook.Close(Type.Missing, Type.Missing, Type.Missing);
+                workBook = null;
                 app.Quit();
+                app = null;
                 Clipboard.SetText(directoryPath);
                 if (Alert.YesNo(owner, this.GetAlertMessage(directoryPath)))
                 {
@@ -145,10 +147,20 @@ namespace GARTARO.Data.CS.Documents.RussianPostExcel
             }
             finally
             {
-                // Only the managed references are dropped here. The Excel objects are not
-                // explicitly released.
+                // After a failure the workbook is closed unsaved and Excel quit, so no hidden Excel
+                // process is left running.
                 sheet = null;
+                if (workBook != null)
+                {
+                    try { workBook.Close(false, Type.Missing, Type.Missing); }
+                    catch (COMException) { }
+                }
                 workBook = null;
+                if (app != null)
+                {
+                    try { app.Quit(); }
+                    catch (COMException) { }
+                }
                 app = null;
             }
         }
