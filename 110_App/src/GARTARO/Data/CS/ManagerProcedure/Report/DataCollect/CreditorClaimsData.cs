@@ -428,7 +428,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
 
                             CreditorRegistryDataSet lregG = new CreditorRegistryDataSet();
                             LedgerRepository.FillByGuidAndDateAlt(groupId,
-                                                    DateTime.MaxValue,
+                                                    bydate,
                                                     lregG,
                                                     null);
 
