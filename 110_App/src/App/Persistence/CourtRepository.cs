@@ -298,9 +298,9 @@ namespace App.Persistence
                         {
                             courtProcedureInfo.ManagerId = reader.GetGuid(0);
                             courtProcedureInfo.ProcedureType = reader.GetGuid(1);
-                            // ManagerId, ProcedureType and OrderNumber are read without a DBNull
-                            // check, so a NULL in any of them throws.
-                            courtProcedureInfo.OrderNumber = reader.GetString(2);
+                            // ManagerId and ProcedureType are read without a DBNull check, so a
+                            // NULL in either of them throws.
+                            courtProcedureInfo.OrderNumber = !reader.IsDBNull(2) ? reader.GetString(2) : null;
                             courtProcedureInfo.OrderDate = !reader.IsDBNull(3) ? reader.GetDateTime(3).ToShortDateString() : null;
                             courtProcedureInfo.FinishDate = !reader.IsDBNull(4) ? reader.GetDateTime(4).ToShortDateString() : null;
                             courtProcedureInfo.NextSessionDate = !reader.IsDBNull(5) ? reader.GetDateTime(5).ToShortDateString() : null;
@@ -381,16 +381,16 @@ namespace App.Persistence
                         while (reader.Read())
                         {
                             debtorInfo.Id = reader.GetGuid(0);
-                            // These columns are read with GetString and no DBNull check, so a NULL
-                            // in any of them makes the whole read fail.
+                            // Inn and the names are read with GetString and no DBNull check, so a
+                            // NULL in any of them makes the whole read fail.
                             debtorInfo.Inn = reader.GetString(1);
                             debtorInfo.FullName = reader.GetString(2);
                             debtorInfo.ShortName = reader.GetString(3);
-                            debtorInfo.Snils = reader.GetString(4);
-                            debtorInfo.Ogrn = reader.GetString(5);
+                            debtorInfo.Snils = !reader.IsDBNull(4) ? reader.GetString(4) : null;
+                            debtorInfo.Ogrn = !reader.IsDBNull(5) ? reader.GetString(5) : null;
                             // Ogrnip is filled from the same column as Ogrn. Column 6 is not read.
-                            debtorInfo.Ogrnip = reader.GetString(5);
-                            debtorInfo.Address = new OBVEVO.Domain.Address.Address() { PostIndex = reader.GetString(7), Subject = reader.GetString(8), City = reader.GetString(9), Street = reader.GetString(10) };
+                            debtorInfo.Ogrnip = !reader.IsDBNull(5) ? reader.GetString(5) : null;
+                            debtorInfo.Address = new OBVEVO.Domain.Address.Address() { PostIndex = !reader.IsDBNull(7) ? reader.GetString(7) : null, Subject = !reader.IsDBNull(8) ? reader.GetString(8) : null, City = !reader.IsDBNull(9) ? reader.GetString(9) : null, Street = !reader.IsDBNull(10) ? reader.GetString(10) : null };
                         }
                     }
                 }
