@@ -243,9 +243,11 @@ namespace GARTARO.MonitoringProcedures.EFRSB.IntroductionOfTheProcedure
         {
             return TaskRunWithCallback(() =>
             {
-                UpdateQueryInfoByJson(json);
+                var queryModel = JsonConvert.DeserializeObject<QueryInfo>(json);
+                UpdateFilterBySettings(queryModel);
+                QueryModel = queryModel;
                 // The form is shown on the UI thread, and this worker task waits until it returns.
-                var isFormClosed = (bool)_form.Invoke((Func<bool>)(() => _bridge.DoMessageEfrsb(QueryModel, _form)));
+                var isFormClosed = (bool)_form.Invoke((Func<bool>)(() => _bridge.DoMessageEfrsb(queryModel, _form)));
                 return JsonConvert.SerializeObject(isFormClosed);
             });
         }
