@@ -153,8 +153,7 @@ namespace GALRIRIX.KmImport
             currentItem.Comment = "Импортировано из 1С";
 
             _itogi.SelectAccounts();
-            // Each account overwrites PriceBalance, so the item holds the last account's value
-            // only.
+            // Each account adds its balance to PriceBalance.
             while (_itogi.GetAccount())
             {
                 if (_itogi.SelectCurrencies() && _itogi.GetCurrency())
@@ -170,15 +169,16 @@ namespace GALRIRIX.KmImport
                     double Rate = (double)((IReference)_refCurrency.GetAttrib("Курс")).GetValue(this._itogiOnDate);
                     double Multiplicity = (double)((IReference)_refCurrency.GetAttrib("Кратность")).GetValue(this._itogiOnDate);
 
-                    currentItem.PriceBalance = _itogi.FDB();
-                    currentItem.PriceBalance *= Rate;
+                    double balance = _itogi.FDB();
+                    balance *= Rate;
                     // Division by zero on double gives Infinity rather than an exception, so this
                     // catch does not guard against a zero multiplicity.
-                    try { currentItem.PriceBalance /= Multiplicity; }
+                    try { balance /= Multiplicity; }
                     catch { };
+                    currentItem.PriceBalance += balance;
                 }
                 else
-                    currentItem.PriceBalance = _itogi.FDB();
+                    currentItem.PriceBalance += _itogi.FDB();
             }
 
             return currentItem;
