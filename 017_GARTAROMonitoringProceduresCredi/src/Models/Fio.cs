@@ -18,9 +18,9 @@ namespace GARTARO.MonitoringProcedures.CreditorClaim.Models
             StringBuilder sb = new StringBuilder();
             if (!string.IsNullOrEmpty(LastName))
                 sb.AppendFormat($"{LastName.Trim()}");
-            if (!string.IsNullOrEmpty(FirstName))
+            if (!string.IsNullOrWhiteSpace(FirstName))
                 sb.Append($" {FirstName.Trim().Substring(0, 1)}.");
-            if (!string.IsNullOrEmpty(MiddleName))
+            if (!string.IsNullOrWhiteSpace(MiddleName))
                 sb.Append($" {MiddleName.Trim().Substring(0, 1)}.");
             return sb.ToString();
         }
