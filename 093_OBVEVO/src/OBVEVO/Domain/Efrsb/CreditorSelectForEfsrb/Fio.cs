@@ -72,10 +72,10 @@ namespace OBVEVO.Domain.Efrsb.CreditorSelectForEfsrb
             if (!string.IsNullOrEmpty(LastName))
                 result.AppendFormat("{0}", LastName.Trim());
 
-            if (!string.IsNullOrEmpty(FirstName))
+            if (!string.IsNullOrWhiteSpace(FirstName))
                 result.Append(" " + FirstName.Trim().Substring(0, 1) + ".");
 
-            if (!string.IsNullOrEmpty(MiddleName))
+            if (!string.IsNullOrWhiteSpace(MiddleName))
                 result.Append(" " + MiddleName.Trim().Substring(0, 1) + ".");
             
             return result.ToString();
