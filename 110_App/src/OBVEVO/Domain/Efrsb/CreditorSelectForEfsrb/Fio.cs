@@ -40,13 +40,11 @@ namespace OBVEVO.Domain.Efrsb.CreditorSelectForEfsrb
             {
                 result.AppendFormat($"{LastName?.Trim()}");
             }
-            if (!string.IsNullOrEmpty(FirstName))
+            if (!string.IsNullOrWhiteSpace(FirstName))
             {
-                // The check runs on the untrimmed value, so an all-space FirstName passes it and
-                // Substring(0, 1) on the trimmed empty string throws.
                 result.Append($" {FirstName.Trim().Substring(0, 1)}.");
             }
-            if (!string.IsNullOrEmpty(MiddleName))
+            if (!string.IsNullOrWhiteSpace(MiddleName))
             {
                 result.Append($" {MiddleName.Trim().Substring(0, 1)}.");
             }
