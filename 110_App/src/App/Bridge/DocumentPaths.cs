@@ -44,6 +44,10 @@ internal static class DocumentPaths
   {
     if (string.IsNullOrEmpty(scan.FilePath) || !Path.IsPathRooted(scan.FilePath))
       return;
+    // Only a path inside the folder is made relative; a sibling folder whose name begins with the
+    // folder's name keeps its full path.
+    if (!scan.FilePath.StartsWith(folder.TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar, StringComparison.Ordinal))
+      return;
     // Removes the folder prefix and the leading separator left behind, so the stored path stays
     // relative.
     scan.FilePath = scan.FilePath.Replace(folder, StringTable.ao()).TrimStart(Path.DirectorySeparatorChar);
