@@ -113,16 +113,17 @@ namespace Addresses
 
                 // A null type matches another null type, so there is at most one scan per type.
                 DocumentScan oldDocument = scanDocumentList.DocumentsList.FirstOrDefault(dm => (dm.Type ?? StringTable.ao()) == (selectedFile.Type ?? StringTable.ao()));
+                string oldPath = null;
                 if (oldDocument != null)
                 {
                     var path = oldDocument.FilePath;
                     //Если да - запрос пользователю на подтверждение замены.
                     var documentType = StringTable.bfW() + documentTypeDict[oldDocument.Type] + StringTable.bfw();
-                    // The old file is deleted only when the user confirms and it still exists;
-                    // otherwise nothing is replaced.
+                    // The old file is deleted only when the user confirms and it still exists,
+                    // after the new one is copied; otherwise nothing is replaced.
                     if (notifyProvider.Confirm(watermark, documentType) && File.Exists(path))
                     {
-                        File.Delete(path);
+                        oldPath = path;
                     }
                     else
                     {
@@ -136,7 +137,14 @@ namespace Addresses
                 selectedFile.Name = filename;
                 var fullFileName = Path.Combine(ppaFolder, filename);
                 // Overwrites an existing copy of the same name.
-                File.Copy(selectedFile.FilePath, fullFileName, true);
+                if (!string.Equals(Path.GetFullPath(selectedFile.FilePath), Path.GetFullPath(fullFileName), StringComparison.OrdinalIgnoreCase))
+                {
+                    File.Copy(selectedFile.FilePath, fullFileName, true);
+                }
+                if (oldPath != null && !string.Equals(Path.GetFullPath(oldPath), Path.GetFullPath(fullFileName), StringComparison.OrdinalIgnoreCase))
+                {
+                    File.Delete(oldPath);
+                }
 
                 selectedFile.FilePath = fullFileName;
                 // The old entry for the type is dropped before the new one is added, keeping one
