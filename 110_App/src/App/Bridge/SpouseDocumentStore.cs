@@ -324,7 +324,7 @@ namespace App.Bridge
                 var filePath = docEntry.Value;
 
                 var fileName = Path.Combine(_docPath, filePath);
-                var tempFilePath = Path.Combine(_tempDir, filePath);
+                var tempFilePath = Path.Combine(_tempDir, Path.GetFileName(filePath));
 
                 if (File.Exists(tempFilePath))
                 {
