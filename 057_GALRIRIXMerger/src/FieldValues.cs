@@ -31,11 +31,11 @@ public class FieldValues
 		/// <summary>
 		/// Prefers New when it is longer than Old, equal to it, or Old is empty. For example Old
 		/// "Ann" with New "Anna" gives "Anna"; different values of equal length return false. If
-		/// Old is not null but New is, New.Length throws.
+		/// New is null and Old is not empty, Old is kept.
 		/// </summary>
 		public bool DefaultMerge()
 		{
-			if( Old == null || New.Length > Old.Length || New == Old || Old == "" )
+			if( Old == null || (New != null && New.Length > Old.Length) || New == Old || Old == "" )
 			{
 				Merged = New;
 				return true;
