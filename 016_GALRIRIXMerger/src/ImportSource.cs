@@ -290,7 +290,7 @@ namespace GALRIRIX.Merger
             openFileDialog.FilterIndex = n;
             // With no path yet, the dialog starts in the user's documents folder. Otherwise it
             // starts in the folder of the current file.
-            openFileDialog.InitialDirectory = this.txtFilePath.Text == "" ? Environment.GetFolderPath(Environment.SpecialFolder.Personal) : Path.GetDirectoryName(this.txtFilePath.Text);
+            openFileDialog.InitialDirectory = this.txtFilePath.Text == "" || this.txtFilePath.Text.IndexOfAny(Path.GetInvalidPathChars()) >= 0 ? Environment.GetFolderPath(Environment.SpecialFolder.Personal) : Path.GetDirectoryName(this.txtFilePath.Text);
             openFileDialog.Title = "Открыть файл";
             // Puts the process current directory back after the dialog closes.
             openFileDialog.RestoreDirectory = true;
@@ -312,7 +312,7 @@ namespace GALRIRIX.Merger
             int i = 1;
             // Upper-cased to match Extension, which the constructor upper-cases. Example:
             // "list.Csv" gives "CSV", which matches the first type, so n is 1.
-            string currentExtension = this.txtFilePath.Text == "" ? "" : Path.GetExtension(this.txtFilePath.Text).TrimStart('.').ToUpper();
+            string currentExtension = this.txtFilePath.Text == "" || this.txtFilePath.Text.IndexOfAny(Path.GetInvalidPathChars()) >= 0 ? "" : Path.GetExtension(this.txtFilePath.Text).TrimStart('.').ToUpper();
             foreach (ImportFileTypeSpecification x in this.possibleFileTypes)
             {
                 // Example entry: "CSV (*.csv)|*.csv|".
@@ -348,7 +348,7 @@ namespace GALRIRIX.Merger
         private void OnChanged(object sender, System.EventArgs e)
         {
             // When no type matches the extension, the current selection stays as it is.
-            string currentExtension = this.txtFilePath.Text == "" ? "" : Path.GetExtension(this.txtFilePath.Text).TrimStart('.').ToUpper();
+            string currentExtension = this.txtFilePath.Text == "" || this.txtFilePath.Text.IndexOfAny(Path.GetInvalidPathChars()) >= 0 ? "" : Path.GetExtension(this.txtFilePath.Text).TrimStart('.').ToUpper();
             foreach (ImportFileTypeSpecification x in this.possibleFileTypes)
             {
                 if (currentExtension == x.Extension)
