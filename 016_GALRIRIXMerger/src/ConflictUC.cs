@@ -225,7 +225,10 @@ namespace GALRIRIX.Merger
 		/// </summary>
 		protected virtual void UpdateTable_Handler(object sender, System.EventArgs e)
 		{
-			ucFieldTable.UpdateGrid();
+			if( m_Fields != null )
+				SetData( m_Fields );
+			else
+				ucFieldTable.UpdateGrid();
 			ucFieldTable.Visible = ( Decision != ConflictDecision.Ignore );
 			ucNotImportMessage.Visible = ( Decision == ConflictDecision.Ignore );
 			lProperties.Visible = (Decision != ConflictDecision.Ignore);
