@@ -37,7 +37,14 @@ namespace MIRENOR.API.Service.DigitalSignature.Forms
         #region Methods
         private async void DigitalService_Load(object sender, EventArgs e)
         {
-            await InitializeWebView2Async();
+            try
+            {
+                await InitializeWebView2Async();
+            }
+            catch (Exception ex)
+            {
+                _log.Error("Ошибка инициализации WebView2", ex);
+            }
         }
 
         /// <summary>
