@@ -66,14 +66,16 @@ namespace GALRIRIX.Economic.Subjects.Import
 		}
 
 		/// <summary>
-		/// Replaces the option fields with copies, but ListOptions still holds the objects created
-		/// in the constructor, so the properties and that list can then refer to different objects.
+		/// Replaces the option fields with copies and puts the copies in ListOptions in place of
+		/// the objects created in the constructor.
 		/// </summary>
 		public void Load(Options o)
 		{
 			base.Load(o);
 			OptUseInitialForDuplicates = o.OptUseInitialForDuplicates.Copy();
 			OptUpdateContragents = o.OptUpdateContragents.Copy();
+			Option[] copies = { OptUseInitialForDuplicates, OptUpdateContragents };
+			ListOptions = Array.ConvertAll(ListOptions, opt => Array.Find(copies, c => c.Equals(opt)) ?? opt);
 		}
 
         public bool UseInitialForDuplicates
