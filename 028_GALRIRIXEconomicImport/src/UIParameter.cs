@@ -16,19 +16,19 @@ namespace GALRIRIX.Economic.Import
 		public object Id
 		{
 			get{ return GetValue( PARAM_ID ); }
-			set{ AddValue( PARAM_ID, value ); }
+			set{ values[PARAM_ID] = value; }
 		}
 
 		public string Name
 		{
 			get{ return GetValue( PARAM_NAME ) as string;}
-			set{ AddValue( PARAM_NAME, value ); }
+			set{ values[PARAM_NAME] = value; }
 		}
 
 		public object Obj
 		{
 			get{ return GetValue( PARAM_OBJECT ); }
-			set{ AddValue( PARAM_OBJECT, value ); }
+			set{ values[PARAM_OBJECT] = value; }
 		}
 
 		public UIParameter(string name)
@@ -39,8 +39,7 @@ namespace GALRIRIX.Economic.Import
 		}
 
 		/// <summary>
-		/// The first value for a key wins; later calls with the same key are ignored, so Id, Name
-		/// and Obj can each be set only once.
+		/// The first value for a key wins; later calls with the same key are ignored.
 		/// </summary>
 		public void AddValue( string key, object value )
 		{
