@@ -75,6 +75,8 @@ namespace GALRIRIX.Economic.Import.CSV_AO
         {
             // Yields this same object for every row. m_items holds only the current row, so a
             // caller must read its columns before it moves on.
+            m_file.BaseStream.Position = m_dataStart;
+            m_file.DiscardBufferedData();
             foreach (List<string> myList in ReadLine())
             {
                 m_items = myList;
@@ -92,6 +94,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
         {
             // Moves the stream back so the pass starts again from the first line of the file.
             m_file.BaseStream.Position = m_dataStart;
+            m_file.DiscardBufferedData();
             // ReadLine counts lines from 1, so FromRow = 1 skips line 1 and starts with line 2.
             StartWithLineNumber = FromRow + 1;
             foreach (List<string> myList in ReadLine())
