@@ -140,6 +140,8 @@ namespace GALRIRIX.Economic.Import.CSV_AO
         }
         public System.Collections.IEnumerable GetRows()
         {
+            this.fi.BaseStream.Position = dataStart;
+            this.fi.DiscardBufferedData();
             foreach (var item in ReadLine())
             {
                     this.datastring = item;
@@ -154,9 +156,9 @@ namespace GALRIRIX.Economic.Import.CSV_AO
         /// </summary>
         public System.Collections.IEnumerable GetExactRows(int FromRow)
         {
-            // The rewind does not call DiscardBufferedData, so text already buffered by an earlier
-            // read can still be returned first.
+            // The rewind also drops the text buffered by an earlier read.
             this.fi.BaseStream.Position = dataStart;
+            this.fi.DiscardBufferedData();
             // FromRow is treated as 0-based: FromRow 2 starts at the file's third line.
             this.StartWithLineNumber = FromRow + 1;
 
