@@ -63,7 +63,7 @@ namespace GALRIRIX.Economic.Import
 			// Selecting the saved sheet raises SelectedIndexChanged, which loads the preview
 			// before the saved first line is restored.
 			Load_cboxTableNames(settings.start_page);
-			FirstLine.Value = settings.first_line + 1;
+			FirstLine.Value = Math.Min(settings.first_line + 1, FirstLine.Maximum);
 			bool bfile =
 				settings.type == SourceType.CSV ||
 				settings.type == SourceType.OpenOfficeScv ||
@@ -493,9 +493,13 @@ namespace GALRIRIX.Economic.Import
 		}
 		private void Load_cboxTableNames(object Sender, System.EventArgs e)
 		{
+			int selected_index = cboxTableNames.SelectedIndex;
 			ISource source = m_SourceBatch.GetSource(cboxTableNames.SelectedIndex);
 			System.Data.DataTable table = new System.Data.DataTable(cboxTableNames.SelectedItem.ToString());
 			FillDataTableForPreview(source, table);
+			// Another sheet picked while this preview loaded has already shown its own preview.
+			if (selected_index != cboxTableNames.SelectedIndex)
+				return;
 			// The label names the preview limit only when the source has at least MaxRowInTable
 			// rows.
 			lGrid.Text = MaxRowInTable > source.Count ?
