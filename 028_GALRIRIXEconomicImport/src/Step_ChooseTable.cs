@@ -94,7 +94,7 @@ namespace GALRIRIX.Economic.Import
 
             Load_cboxTableNames(settings.start_page);
             // Loaded 0-based, shown 1-based.
-            ctrlFirstLine.Value = settings.first_line + 1;
+            ctrlFirstLine.Value = Math.Min(settings.first_line + 1, ctrlFirstLine.Maximum);
             bool Is_CSV = settings.type == SourceType.CSV ||
                 settings.type == SourceType.OpenOfficeScv ||
                 settings.type == SourceType.CSV_AO;
@@ -530,10 +530,14 @@ namespace GALRIRIX.Economic.Import
 
         private void cboxTableNames_SelectedIndexChanged(object sender, System.EventArgs e)
         {
+            int selected_index = cboxTableNames.SelectedIndex;
             ISource source = m_source_batch.GetSource(cboxTableNames.SelectedIndex);
 
             DataTable table = new DataTable(cboxTableNames.SelectedItem.ToString());
             FillDataTableForPreview(source, table);
+            // Another sheet picked while this preview loaded has already shown its own preview.
+            if (selected_index != cboxTableNames.SelectedIndex)
+                return;
             // Превью первых записей
             if (MaxRowInTable > source.Count)
                 lGrid.Text = String.Format("Предварительный просмотр");
