@@ -48,8 +48,7 @@ namespace OBVEVO.Analytics.API
         #region Methods
         public MimelioServerResponse<MimelioManager> Search(string searchString)
         {
-            // The name is inserted without URL encoding, so spaces or & in it change the query.
-            string url = string.Format("{0}/manager?auth_token={1}&fio={2}", Server, Token, searchString);
+            string url = string.Format("{0}/manager?auth_token={1}&fio={2}", Server, Token, Uri.EscapeDataString(searchString ?? string.Empty));
             try
             {
                 var strResult = GetResponse(url);
