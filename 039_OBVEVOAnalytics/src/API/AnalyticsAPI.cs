@@ -127,10 +127,12 @@ namespace OBVEVO.Analytics.API
         {
             int size = 1024;
             StringBuilder cookieData = new StringBuilder(size);
-            // The buffer holds 1024 characters; size is passed by reference and receives the real
-            // length, but the return value is ignored, so a longer cookie leaves the builder empty
-            // and the cookie becomes an empty string.
-            Browser.InternetGetCookie(APIStorageLinks.LinkUrl, null, cookieData, ref size);
+            // The buffer holds 1024 characters and is enlarged when the cookies need more.
+            if (!Browser.InternetGetCookie(APIStorageLinks.LinkUrl, null, cookieData, ref size) && size > cookieData.Capacity)
+            {
+                cookieData = new StringBuilder(size);
+                Browser.InternetGetCookie(APIStorageLinks.LinkUrl, null, cookieData, ref size);
+            }
             // Assigns only on change, which avoids rewriting the header on every pooled client for
             // each request.
             if (string.Compare(Cookie, cookieData.ToString()) != 0)
