@@ -74,10 +74,14 @@ namespace Contacts
         /// </summary>
         private void SyncSessionCookie()
         {
-            // The buffer holds up to 1024 characters; a longer cookie is not read.
+            // The buffer holds 1024 characters and is enlarged when the cookies need more.
             int num = 1024;
             var stringBuilder = new StringBuilder(num);
-            ScriptBrowser.InternetGetCookie(ApiRoutes.BaseUrl, null, stringBuilder, ref num);
+            if (!ScriptBrowser.InternetGetCookie(ApiRoutes.BaseUrl, null, stringBuilder, ref num) && num > stringBuilder.Capacity)
+            {
+                stringBuilder = new StringBuilder(num);
+                ScriptBrowser.InternetGetCookie(ApiRoutes.BaseUrl, null, stringBuilder, ref num);
+            }
             if (string.Compare(SessionCookie(), stringBuilder.ToString()) != 0)
             {
                 UpdateSessionCookie(stringBuilder.ToString());
