@@ -35,11 +35,11 @@ namespace valvinia.evrono.Classes.Services
             var debtor = Связь_с_LORDATEC.Должник();
             result.results.паспорт = new JSONDebtorPassport()
             {
-                серия = debtor.паспорт.серия,
-                номер = debtor.паспорт.номер,
-                дата = debtor.паспорт.дата,
-                код = debtor.паспорт.код,
-                выдан = debtor.паспорт.выдан
+                серия = debtor.паспорт != null ? debtor.паспорт.серия : default,
+                номер = debtor.паспорт != null ? debtor.паспорт.номер : default,
+                дата = debtor.паспорт != null ? debtor.паспорт.дата : default,
+                код = debtor.паспорт != null ? debtor.паспорт.код : default,
+                выдан = debtor.паспорт != null ? debtor.паспорт.выдан : default
             };
             result.results.дата_рождения = debtor.дата_рождения;
             result.results.номер_дела = debtor.номер_дела;
