@@ -346,9 +346,8 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.DAO
       {
         if (sb.Length > 0)
           sb.Append("AND ");
-        sb.Append("MP.submit_date BETWEEN @submit_date0 AND @submit_date1 ");
-        // BETWEEN includes both ends, so for 05.03 the range runs from 05.03 00:00 to 06.03 00:00
-        // inclusive, which also matches a value of exactly midnight on the next day.
+        sb.Append("MP.submit_date >= @submit_date0 AND MP.submit_date < @submit_date1 ");
+        // For 05.03 the range runs from 05.03 00:00, included, to 06.03 00:00, excluded.
         DateTime value = query.SubmitDateSearch.Value.Date;
         cmd.AddParameterWithValue("@submit_date0", DbType.Date, value);
         cmd.AddParameterWithValue("@submit_date1", DbType.Date, value.AddDays(1));
