@@ -379,10 +379,9 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.DAO
             if (query.SubmitDateSearch.HasValue)
             {
                 if (sb.Length > 0) sb.Append("AND ");
-                // The upper bound is the next midnight, so the whole chosen day is covered;
-                // BETWEEN is inclusive and would also take a record stamped exactly at that
-                // midnight.
-                sb.Append("MP.submit_date BETWEEN @submit_date0 AND @submit_date1 ");
+                // The upper bound is the next midnight, excluded, so the whole chosen day and
+                // nothing of the next is covered.
+                sb.Append("MP.submit_date >= @submit_date0 AND MP.submit_date < @submit_date1 ");
                 if (addCmdParameters)
                 {
                     DateTime date = query.SubmitDateSearch.Value.Date;
