@@ -73,20 +73,25 @@ namespace Api
 
         /// <summary>
         /// Returns the first idle client, or creates and keeps a new one when all are busy, so the
-        /// pool only grows. The lookup and the later SetInUse are separate steps, so two threads
-        /// can pick the same idle client.
+        /// pool only grows. The list is locked and the chosen client is marked in use before the
+        /// lock is released, so two threads never pick the same client.
         /// </summary>
         protected virtual ConfigurableWebClient GetClient()
         {
             this.log.DebugFormat(StringTable.CY(), this.clients.Count);
-            ConfigurableWebClient candidateWebClient = this.clients.FirstOrDefault(web => !web.InUse());
-            if (this.clients.Count == 0 || candidateWebClient == null)
+            lock (this.clients)
             {
-                ConfigurableWebClient client = this.CreateClient();
-                this.clients.Add(client);
-                return client;
+                ConfigurableWebClient candidateWebClient = this.clients.FirstOrDefault(web => !web.InUse());
+                if (this.clients.Count == 0 || candidateWebClient == null)
+                {
+                    ConfigurableWebClient client = this.CreateClient();
+                    client.SetInUse(true);
+                    this.clients.Add(client);
+                    return client;
+                }
+                candidateWebClient.SetInUse(true);
+                return candidateWebClient;
             }
-            return candidateWebClient;
         }
 
         // Protected fields
@@ -109,8 +114,8 @@ namespace Api
             {
                 client = this.GetClient();
                 client.SetInUse(true);
-                // The client is reused, so this header is added again on every call.
-                client.Headers.Add(StringTable.CZ(), StringTable.Cz());
+                // The indexer replaces the header on a reused client instead of appending it.
+                client.Headers[StringTable.CZ()] = StringTable.Cz();
                 string text = client.DownloadString(url);
                 return text;
             }
