@@ -41,7 +41,7 @@ namespace OBVEVO.Reports.CS.ReportLib
 
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            return Parameter == null ? 0 : Parameter.GetHashCode();
         }
 
         public override bool Equals(object obj)
