@@ -139,6 +139,13 @@ namespace OBVEVO.Reports.CS.ReportLib
 		{
 			caption.Text = _document.Name.Trim();
 
+			if (_widgets != null)
+			{
+				foreach (IElementWidget old in _widgets.Values)
+				{
+					((UserControl)old).Dispose();
+				}
+			}
 			_widgets = new Hashtable();
 	
 			this.SuspendLayout();
