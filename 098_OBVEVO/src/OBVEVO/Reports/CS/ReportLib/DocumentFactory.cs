@@ -204,6 +204,7 @@ namespace OBVEVO.Reports.CS.ReportLib
             DocumentMetaInfo meta = GetMetaInfo(documentId);
 
             // добавляется каждый id-элемент документа
+            if (meta.Form != null && meta.Form.Length > 0)
             foreach (string id in GetDocumentElementKeys(documentId, meta.Form))
             {
                 meta.AddElementId(id);
