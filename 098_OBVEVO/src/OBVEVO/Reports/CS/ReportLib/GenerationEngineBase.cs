@@ -62,8 +62,12 @@ namespace OBVEVO.Reports.CS.ReportLib
             var baseName = elem.Name;
             var preprefix = String.Format("{0}.", Config.TheInstance.AppPrefix);
             // Strips a leading "AppPrefix." from the prefix. When it is absent, the element's own
-            // name is returned.
-            if (prefix.StartsWith(preprefix))
+            // name is returned. When AppPrefix is empty the whole prefix is returned.
+            if (Config.TheInstance.AppPrefix == String.Empty)
+            {
+                baseName = prefix;
+            }
+            else if (prefix.StartsWith(preprefix))
             {
                 baseName = prefix.Substring(preprefix.Length, 
                     prefix.Length - preprefix.Length);
