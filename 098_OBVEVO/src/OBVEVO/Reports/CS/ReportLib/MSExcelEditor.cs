@@ -325,7 +325,8 @@ namespace OBVEVO.Reports.CS.ReportLib
 			if (_excelApp != null)
 			{
 				// дабы не возиться с диалоговыми окнами при выходе
-				_excelApp.ActiveWorkbook.Saved = true;
+				if (_excelApp.ActiveWorkbook != null)
+					_excelApp.ActiveWorkbook.Saved = true;
 				_excelApp.Quit();
 				Disjoin();
 			}
