@@ -69,7 +69,8 @@ namespace OBVEVO.Reports.CS.ReportLib
         public void OpenDoc(string template, string content, string caption, string dstFileName)
         {
             _log.DebugFormat("Openning of document teplate '{0}' content '{1}'", template, content);
-            _CreateWordApp(true);
+            if (_wordApp == null)
+                _CreateWordApp(true);
 
             // An empty destination means a generated temp name; any existing file there is
             // overwritten.
@@ -909,9 +910,9 @@ namespace OBVEVO.Reports.CS.ReportLib
                 {
                     string file = Config.TheInstance.TplDir + GetFieldValue(fld);
                     _log.DebugFormat("Inserting file {0}...", file);
-                    // A missing file returns from the whole method, so later file fields stay
-                    // unprocessed; finally still deletes this one.
-                    if (!File.Exists(file)) return;
+                    // A missing file skips only this field; later file fields are still
+                    // processed, and finally still deletes this one.
+                    if (!File.Exists(file)) continue;
                     // Генерируем html из шаблона и XML-данных и запихиваем в Word
                     string tmpFile = Document._GenTmpName("html", "html");
                     Document.GenerateHTML(tmpFile, file, xmldom);
