@@ -269,6 +269,8 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
         if (((Word.Bookmark)book).Name.StartsWith(name))
           ind++;
       }
+      while (ind > 0 && this._word.ActiveDocument.Bookmarks.Exists(name + ind.ToString()))
+        ind++;
       return (ind == 0 ? name : name + ind.ToString());
     }
 
