@@ -364,8 +364,9 @@ namespace App.Elements
 				if (Application != null)
 				{
 					// Setting Saved to true suppresses the save prompt so Quit does not block on a
-					// dialog; any failure, including a missing active workbook, is swallowed.
-					Application.ActiveWorkbook.Saved = true;
+					// dialog; with no workbook left open Quit is still called.
+					if (Application.ActiveWorkbook != null)
+						Application.ActiveWorkbook.Saved = true;
 					Application.Quit();
 					PreClose();
 				}
