@@ -127,9 +127,9 @@ public class WordSession : IStateControl
     public void CopyTemplateAndOpen(string template, string contentFile, string caption, string fileName)
     {
         Log.DebugFormat(StringTable.diY(), template, contentFile);
-        // Always starts a new hidden instance, even if one already exists; the earlier reference
-        // is overwritten without being released.
-        CreateApplication(true);
+        // Starts a hidden instance only when none exists, so an instance left by a scan is reused.
+        if (Application == null)
+            CreateApplication(true);
 
         // An empty fileName means a throwaway temporary copy; any other value is the final output
         // path.
@@ -1179,9 +1179,8 @@ public class WordSession : IStateControl
 
                 if (!File.Exists(fileName))
                 {
-                    // A missing template file ends the whole loop, not just this bookmark,
-                    // although finally still runs for the current one.
-                    return;
+                    // A missing template file skips only this bookmark; finally still runs for it.
+                    continue;
                 }
 
                 string execPath = XmlReport.CreateTempPath(StringTable.bJd(), StringTable.bJd());
