@@ -48,13 +48,9 @@ namespace App.Appointments
             Name = name;
         }
 
-        /// <summary>
-        /// Hash stays reference-based while Equals compares Name, so two equal parameters can hash
-        /// differently and hashed collections may treat them as distinct.
-        /// </summary>
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            return Name == null ? 0 : Name.GetHashCode();
         }
 
         public override bool Equals(object other)
