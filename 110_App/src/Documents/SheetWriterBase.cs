@@ -263,6 +263,7 @@ namespace Documents
 			{
 				if (item.Name.StartsWith(name)) count += 1;
 			}
+			while (count > 0 && Document.ActiveDocument.Bookmarks.Exists(name + count)) count += 1;
 			if (count == 0) return name;
 			else return name + count;
 		}
