@@ -138,7 +138,7 @@ namespace Efrsb.Messages
             var code = Guid.NewGuid();
 
             // The chosen path is URI-escaped before being handed back to the page.
-            System.Threading.Tasks.Task.Run(() => Uri.EscapeUriString((string)Invoke(new Func<string>(() => bl.PrintScans(this)))))
+            System.Threading.Tasks.Task.Run(() => { var path = (string)Invoke(new Func<string>(() => bl.PrintScans(this))); return path == null ? null : Uri.EscapeUriString(path); })
                 .ContinueWith(tsk => this.disp_call_function(code, tsk, "Ошибка при выборе документа"));
 
             return code.ToString();
@@ -172,9 +172,13 @@ namespace Efrsb.Messages
                             return;
                         }
 
-                        DialogResult = System.Windows.Forms.DialogResult.OK;
-                        // Close runs from a continuation on a pool thread.
-                        Close();
+                        // The continuation runs on a pool thread, so DialogResult and Close go
+                        // through Invoke.
+                        Invoke(new Action(() =>
+                        {
+                            DialogResult = System.Windows.Forms.DialogResult.OK;
+                            Close();
+                        }));
                     });
 
             return code.ToString();
