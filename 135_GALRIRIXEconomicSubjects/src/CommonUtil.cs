@@ -61,6 +61,8 @@ namespace GALRIRIX.Economic.Subjects
 			{
 				if( reader.NodeType == XmlNodeType.Element )
 				{
+					if ( reader.IsEmptyElement )
+						continue;
 					if( "ZipCode" == reader.Name )
 					{
 						if ( reader.Read() && ( reader.NodeType == XmlNodeType.Text ) )
