@@ -144,6 +144,8 @@ namespace GALRIRIX.Economic.Subjects
                 switch (reader.NodeType)
                 {
                     case XmlNodeType.Element:
+                        if (reader.IsEmptyElement)
+                            break;
                         if ("Note" == reader.Name)
                         {
                             // Read moves onto the text node, so an empty element such as <Note/>
