@@ -99,6 +99,8 @@ namespace GALRIRIX.Economic.Subjects
                 switch (reader.NodeType)
                 {
                     case XmlNodeType.Element:
+                        if (reader.IsEmptyElement)
+                            break;
                         // This check stands apart from the else-if chain below. After it reads the
                         // text, the chain tests the name of the text node, which is empty, so no
                         // other branch can match.
