@@ -67,7 +67,8 @@ namespace GALRIRIX.Economic.Subjects.Import
 						// The full-name column is preferred over the first-name column.
 						cf = (cfLast != null) ? cfLast : cfFirst;
 						cf.Parsers.Add(ShortNameFormat.Instance);
-						cf.Parsers.Add(NameFormat.Instance);
+						if (m_Settings.FindColumnForParser(NameFormat.Instance) == null)
+							cf.Parsers.Add(NameFormat.Instance);
 					}
 				}
 
