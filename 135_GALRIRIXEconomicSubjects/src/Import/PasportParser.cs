@@ -13,7 +13,7 @@ namespace GALRIRIX.Economic.Subjects.Import
 
     public static Match Number(string txt)
     {
-      return Regex.Match(txt, @"(\d{6})");
+      return Regex.Match(txt, @"(\d{6})(?!\d)");
     }
 
     public static Match WhoIssued(string txt)
