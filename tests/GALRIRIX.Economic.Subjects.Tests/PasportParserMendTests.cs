@@ -1,0 +1,18 @@
+using GALRIRIX.Economic.Subjects.Import;
+using Xunit;
+
+namespace GALRIRIX.Economic.Subjects.Tests
+{
+    public class PasportParserMendTests
+    {
+        [Fact]
+        public void SeriesAndNumberWrittenTogetherSplitIntoBoth()
+        {
+            var person = new Mock.NaturalPerson();
+            PassportFullParser.Instance.ParseToItem("4510123456 выдан ОВД Тверского района", person);
+
+            Assert.Equal("4510", person.Passport.Series);
+            Assert.Equal("123456", person.Passport.Number);
+        }
+    }
+}
