@@ -35,8 +35,7 @@ namespace GALRIRIX.Economic.Subjects
 				transaction = ImporterResolve.Home.StartTransaction();
 				ILegalPerson newItem = ((IESHome)ImporterResolve.Home).AddLegalPerson(transaction);
 				LegalPersonUtil.CopyFromTo(orig, newItem);
-				// ChangeFields is called on the source item, not on the new copy.
-				ImporterResolve.Home.ChangeFields(orig);
+				ImporterResolve.Home.ChangeFields(newItem);
 				result = newItem;
 			}
 			else
@@ -45,7 +44,7 @@ namespace GALRIRIX.Economic.Subjects
 				transaction = ImporterResolve.Home.StartTransaction();
 				INaturalPerson newItem = ((IESHome)ImporterResolve.Home).AddNaturalPerson(transaction);
 				NaturalPersonUtil.CopyFromTo(orig, newItem);
-				ImporterResolve.Home.ChangeFields(orig);
+				ImporterResolve.Home.ChangeFields(newItem);
 				result = newItem;
 			}
 			name = SubjectUtil.NameForList((ISubject)result);
