@@ -541,12 +541,20 @@ namespace GALRIRIX.Economic.Subjects.Merger
                 result = ot;
             }
 
-            // A null value is replaced by writing IsNull into the property and reading it back.
-            // Reading therefore mutates the object.
+            // A null value is replaced by writing IsNull into the property (or the list element)
+            // and reading it back. Reading therefore mutates the object.
             if (result == null)
             {
-                t.GetProperty(tree.Name).SetValue(o, tree.IsNull, null);
-                result = t.GetProperty(tree.Name).GetValue(o, null);
+                if (tree.Index != null)
+                {
+                    ((System.Collections.IList)ot)[tree.Index.Value] = tree.IsNull;
+                    result = ((System.Collections.IList)ot)[tree.Index.Value];
+                }
+                else
+                {
+                    t.GetProperty(tree.Name).SetValue(o, tree.IsNull, null);
+                    result = t.GetProperty(tree.Name).GetValue(o, null);
+                }
             }
             return result;
         }
@@ -617,14 +625,20 @@ namespace GALRIRIX.Economic.Subjects.Merger
                 }
                 if (v != null)
                 {
-                    // A Nullable node is converted to the runtime type of its current value, so
-                    // that value must not be null. Other nodes receive the raw string.
-                    if (_tree[mid].Nullable)
+                    // A Nullable node is converted to the runtime type of its current value, or
+                    // of IsNull when that value is null. Other nodes receive the raw string.
+                    if (_tree[mid].Index != null)
+                    {
+                        object item = GetObject(v, _tree[mid]);
+                        ((System.Collections.IList)v.GetType().GetProperty(_tree[mid].Name).GetValue(v, null))[_tree[mid].Index.Value] =
+                            _tree[mid].Nullable ? ToObject(item.GetType(), txt) : txt;
+                    }
+                    else if (_tree[mid].Nullable)
                     {
                         v.GetType().GetProperty(_tree[mid].Name)
                             .SetValue(v,
-                                ToObject(v.GetType().GetProperty(
-                                    _tree[mid].Name).GetValue(v, null).GetType(), txt), null);
+                                ToObject((v.GetType().GetProperty(
+                                    _tree[mid].Name).GetValue(v, null) ?? _tree[mid].IsNull).GetType(), txt), null);
 
                     }
                     else
