@@ -183,9 +183,9 @@ namespace GALRIRIX.Economic.Subjects.UI
 
         private void btnDel_Click(object sender, EventArgs e)
         {
-            // Nothing is deleted when there is no current row, or when the first row has an empty
-            // name, which covers a grid holding only the new-row placeholder.
-            if (dgvCustomFields.CurrentRow == null || (dgvCustomFields.CurrentRow.Index == 0 && dgvCustomFields.CurrentRow.Cells[0].Value == null))
+            // Nothing is deleted when there is no current row, when it is the new-row placeholder,
+            // or when the first row has an empty name.
+            if (dgvCustomFields.CurrentRow == null || dgvCustomFields.CurrentRow.IsNewRow || (dgvCustomFields.CurrentRow.Index == 0 && dgvCustomFields.CurrentRow.Cells[0].Value == null))
                 return;
 
             dgvCustomFields.Rows.Remove(dgvCustomFields.CurrentRow);
