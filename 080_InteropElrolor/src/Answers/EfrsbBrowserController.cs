@@ -76,15 +76,16 @@ namespace Answers
         }
 
         /// <summary>
-        /// The script runs only from NonExecuted, but the chain advances after every call, even
-        /// when the action was not run on this call.
+        /// The script runs only from NonExecuted, and the chain advances only once the action has
+        /// been executed.
         /// </summary>
         internal async Task RunActionScriptAsync(ElrolorActionController ActionBinding)
         {        
             if (ActionBinding.CurrentActionChain.CurrentAction.Status == ElrolorActionStatus.NonExecuted)
                 await ProcessScript(ActionBinding);
 
-            ProcessSuccess(ActionBinding);
+            if (ActionBinding.CurrentActionChain.CurrentAction.Status == ElrolorActionStatus.ActionExecuted)
+                ProcessSuccess(ActionBinding);
         }
 
         /// <summary>
@@ -160,9 +161,9 @@ namespace Answers
                 }
                 else
                 {
-                    // The value is host plus path with no scheme or query. It can equal the check
-                    // URL only if that URL is stored in the same form.
-                    string onlyUrl = url.Host + url.LocalPath;
+                    // The value is scheme, host and path with no query, the form the check URL is
+                    // stored in.
+                    string onlyUrl = url.GetLeftPart(UriPartial.Path);
                     string queryString = url.Query;
 
                     // A login page carrying a returnurl query resets the step to NonExecuted, so
