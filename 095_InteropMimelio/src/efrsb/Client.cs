@@ -85,9 +85,9 @@ namespace Interop.Mimelio.efrsb
         {
             if (String.IsNullOrEmpty(value))
                 return null;
-            // When alternativeLength is 0 the length is never checked; only the digit check
-            // applies. Empty input becomes null in the JSON.
-            if (value.Length != requiredLength && alternativeLength != 0 && value.Length != alternativeLength)
+            // With alternativeLength 0 only requiredLength is accepted. Empty input becomes null
+            // in the JSON.
+            if (value.Length != requiredLength && (alternativeLength == 0 || value.Length != alternativeLength))
                 throw new System.Exception(String.Format("Запрошены объявления ЕФРСБ для поля {0} некорректной длины", value));
             for (int i = 0; i < value.Length; i++)
                 if (!Char.IsDigit(value, i))
