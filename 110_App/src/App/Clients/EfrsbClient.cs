@@ -82,7 +82,7 @@ namespace App.Clients
         private String CheckNumber(String number, int len1, int len2 = 0)
         {
             if (String.IsNullOrEmpty(number)) return null;
-            if (number.Length != len1 && len2 != 0 && number.Length != len2)
+            if (number.Length != len1 && (len2 == 0 || number.Length != len2))
                 throw new Exception(string.Format(StringTable.dSV(), number));
             for (int i = 0; i < number.Length; i++)
             {
@@ -94,8 +94,8 @@ namespace App.Clients
         }
 
         /// <summary>
-        /// Each query becomes a positional array: id, revision, INN (10 or 12), SNILS (11, length
-        /// unchecked), OGRN (13 or 15).
+        /// Each query becomes a positional array: id, revision, INN (10 or 12), SNILS (11), OGRN
+        /// (13 or 15).
         /// </summary>
         private string BuildRequest(List<Запрос_сообщений_по_должнику> request)
         {
