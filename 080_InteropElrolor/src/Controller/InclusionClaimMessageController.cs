@@ -688,7 +688,7 @@ namespace Interop.Elrolor.Controller
                 // A secured (part 1) claim whose commitment is non-voting is left out of the debt
                 // in these queues. For example, a 100.00 secured penalty in queue 3 adds nothing
                 // here and adds 100.00 to the sanctions.
-                if ((claim.Queue == 3 || claim.Queue == 10 || claim.Queue == 41 || claim.Queue == 50)
+                if ((claim.Queue == 3 || claim.Queue == 10 || claim.Queue == 41 || claim.Queue == 42 || claim.Queue == 43 || claim.Queue == 44 || claim.Queue == 50)
                     && claim.Part == 1 && IsCommitmentNonVoting(commitments, claim.ObligationType))
                 {
                     continue;
@@ -932,9 +932,9 @@ namespace Interop.Elrolor.Controller
             using (FormCustomDialog dlg = new FormCustomDialog(Application.ProductName, message, "Продолжить", "Отмена", SystemIcons.Question, 760))
             {
                 dlg.ShowDialog(owner);
-                // Only the second button ("Отмена") cancels. Closing the dialog in any other way
-                // counts as continuing.
-                return !(dlg.CustomDialogResult == FormCustomDialog.CustomDialogResults.Result2);
+                // Only the first button ("Продолжить") continues. "Отмена" or closing the dialog
+                // in any other way cancels.
+                return dlg.CustomDialogResult == FormCustomDialog.CustomDialogResults.Result1;
             }
         }
     }
