@@ -149,4 +149,23 @@ public class EfrsbMessageTextTests : IDisposable
         Assert.Contains("о получении требования кредитора ООО «Ромашка» (ИНН 7701234567, ОГРН 1027700132195) на общую сумму 1", text);
         Assert.Contains("Основание возникновения: Договор займа, № 15 от 02.02.2023. Дата получения требования: 05.06.2023.", text);
     }
+
+    [Fact]
+    public void OutOfRegistryPledgedSanctionIsCountedAsSanctionOnly()
+    {
+        _db.Insert("Commitment", ("commitment_id", Guid.NewGuid()), ("commitment_name", "Неустойка по залогу"), ("non_voting", true));
+        var creditor = new ContactDS().Contact.NewContactRow();
+        creditor.contact_id = Guid.NewGuid();
+        creditor.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company);
+        creditor.lastname = "ООО «Ромашка»";
+        var claims = new List<CreditorClaimInfo>
+        {
+            new CreditorClaimInfo { ContactRow = creditor, DateIn = new DateTime(2023, 6, 5), Queue = 42, Part = 1, Sum = 100m, ObligationType = "Неустойка по залогу" },
+        };
+
+        var record = JArray.Parse(ControllerEFRSB.GetConvertedClaimsForEfrsbMessage(claims)).Single();
+
+        Assert.Equal("0,00", (string)record["PrincipalDebtSum"]);
+        Assert.Equal("100,00", (string)record["FinancialSanctionsSum"]);
+    }
 }
