@@ -82,11 +82,11 @@ namespace OBVEVO.Analytics.API
                 {
                     // Query values and options are URL encoded, so characters such as & or #
                     // in them stay part of the value.
-                    string url = string.Format(getUrl, _server, AuthToken, Enc(value), 20, offset, _version)
+                    string url = string.Format(getUrl, _server, AuthToken, Forms.Browser.GetInHtmlSpecial(value), 20, offset, _version)
                         + string.Format(getSearchOptions,
-                            Enc(options.Category), Enc(options.Region), Enc(options.City),
-                            Enc(options.Street), Enc(options.OGRN), Enc(options.INN),
-                            Enc(options.OKPO), Enc(options.BIK), Enc(options.KPP), Enc(options.Court));
+                            Forms.Browser.GetInHtmlSpecial(options.Category), Forms.Browser.GetInHtmlSpecial(options.Region), Forms.Browser.GetInHtmlSpecial(options.City),
+                            Forms.Browser.GetInHtmlSpecial(options.Street), Forms.Browser.GetInHtmlSpecial(options.OGRN), Forms.Browser.GetInHtmlSpecial(options.INN),
+                            Forms.Browser.GetInHtmlSpecial(options.OKPO), Forms.Browser.GetInHtmlSpecial(options.BIK), Forms.Browser.GetInHtmlSpecial(options.KPP), Forms.Browser.GetInHtmlSpecial(options.Court));
                     var strResult = GetResponse(url);
 
                     result = serializer.Deserialize<SimpleRequest<QueryContacts>>(strResult);
@@ -257,11 +257,6 @@ namespace OBVEVO.Analytics.API
             }
         }        
         #endregion
-
-        private static string Enc(object v)
-        {
-            return v == null ? string.Empty : Uri.EscapeDataString(v.ToString());
-        }
 
         private bool IsWrappedList(string str)
         {

@@ -48,7 +48,7 @@ namespace OBVEVO.Analytics.API
         #region Methods
         public MimelioServerResponse<MimelioManager> Search(string searchString)
         {
-            string url = string.Format("{0}/manager?auth_token={1}&fio={2}", Server, Token, Uri.EscapeDataString(searchString ?? string.Empty));
+            string url = string.Format("{0}/manager?auth_token={1}&fio={2}", Server, Token, Forms.Browser.GetInHtmlSpecial(searchString));
             try
             {
                 var strResult = GetResponse(url);

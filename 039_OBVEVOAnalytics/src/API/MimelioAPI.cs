@@ -94,11 +94,11 @@ namespace OBVEVO.Analytics.API
             {
                 try
                 {
-                    string url = string.Format(getUrl, Server, Token, Enc(value), 20, offset, version)
+                    string url = string.Format(getUrl, Server, Token, Forms.Browser.GetInHtmlSpecial(value), 20, offset, version)
                         + string.Format(getSearchOptions,
-                            Enc(options.Category), Enc(options.Region), Enc(options.City),
-                            Enc(options.Street), Enc(options.OGRN), Enc(options.INN),
-                            Enc(options.OKPO), Enc(options.BIK), Enc(options.KPP), Enc(options.Court));
+                            Forms.Browser.GetInHtmlSpecial(options.Category), Forms.Browser.GetInHtmlSpecial(options.Region), Forms.Browser.GetInHtmlSpecial(options.City),
+                            Forms.Browser.GetInHtmlSpecial(options.Street), Forms.Browser.GetInHtmlSpecial(options.OGRN), Forms.Browser.GetInHtmlSpecial(options.INN),
+                            Forms.Browser.GetInHtmlSpecial(options.OKPO), Forms.Browser.GetInHtmlSpecial(options.BIK), Forms.Browser.GetInHtmlSpecial(options.KPP), Forms.Browser.GetInHtmlSpecial(options.Court));
                     var strResult = GetResponse(url);
                     // As in ManagerSearchAPI, the URL is stored only after a successful response.
                     CurrentRequestText = url;
@@ -155,11 +155,6 @@ namespace OBVEVO.Analytics.API
             }
         }
         
-        private static string Enc(object v)
-        {
-            return v == null ? string.Empty : Uri.EscapeDataString(v.ToString());
-        }
-
         #endregion
         #region Events
 
