@@ -178,8 +178,7 @@ namespace valvinia.evrono.Forms
             var options = new CoreWebView2EnvironmentOptions(
                 additionalBrowserArguments:
                     string.Join(" ", new[] {
-                          "--disable-features=msSmartScreenProtection"
-                          ,"--disable-features=DownloadWarnings"
+                          "--disable-features=msSmartScreenProtection,DownloadWarnings"
                       }.Where(s => !string.IsNullOrWhiteSpace(s)))
             );
 
