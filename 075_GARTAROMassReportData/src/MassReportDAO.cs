@@ -410,8 +410,8 @@ namespace GARTARO.MassReport.Data
         public void CreateOrUpdate(MassReport.Report report, Guid userId, IDbTransaction transaction = null)
         {
             // A report with no period end is filed under the quarter that contains the current
-            // date. The same date is used only for the existence check; Create and Update still
-            // bind report.PeriodEndDate.
+            // date. The same date is used for the existence check and for the Update key; Create
+            // still binds report.PeriodEndDate.
             var periodEndDate = report.PeriodEndDate ?? QuarterHelper.GetQuarterByDate(DateTime.Now).EndDate;
             // Reports are keyed by procedure and period end, so this check decides between an
             // UPDATE of the existing row and an INSERT of a new one.
@@ -429,6 +429,11 @@ namespace GARTARO.MassReport.Data
             {
                 using (var command = _conn.CreateCommand())
                 {
+                    if (transaction != null)
+                    {
+                        command.Transaction = transaction;
+                    }
+
                     command.CommandText = isPG ? CHECK_FOR_EXISTENCE_PG : CHECK_FOR_EXISTENCE_MA;
 
                     command.AddParameterWithValue("@manproc_id", DbType.Guid, manProcId, _dbParamExtension);
@@ -592,10 +597,11 @@ namespace GARTARO.MassReport.Data
                     }
                     cmd.AddParameterWithValue("@is_added_in_background_task", DbType.Boolean, report.IsAddedInBackgroundTask, _dbParamExtension);
                     cmd.AddParameterWithValue("@manProcId", DbType.Guid, report.ManProcId, _dbParamExtension);
-                    // The WHERE clause uses the report's own manproc id and period end. The other
+                    // The WHERE clause uses the report's own manproc id and period end, or the end
+                    // of the current quarter when the report has none. The other
                     // SET values come from the report, apart from user_id, which comes from the
                     // caller.
-                    cmd.AddParameterWithValue("@periodEnd", DbType.DateTime, report.PeriodEndDate, _dbParamExtension);
+                    cmd.AddParameterWithValue("@periodEnd", DbType.DateTime, report.PeriodEndDate ?? QuarterHelper.GetQuarterByDate(DateTime.Now).EndDate, _dbParamExtension);
                     cmd.ExecuteNonQuery();
                 }
             }
