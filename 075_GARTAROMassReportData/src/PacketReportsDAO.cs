@@ -202,7 +202,7 @@ namespace GARTARO.MassReport.Data
             }
             else
             {
-                result = shortname.Length < fullname.Length ? shortname : fullname;
+                result = (string.IsNullOrEmpty(fullname) || shortname.Length < fullname.Length) ? shortname : fullname;
             }
 
             return result;
