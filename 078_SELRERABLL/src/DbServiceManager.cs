@@ -108,6 +108,7 @@ namespace SELRERA.BLL
                 {
                     try
                     {
+                        if (state == ConnectionState.Broken) _connection.Close();
                         _connection.Open();
                     }
                     catch (System.Exception e)
