@@ -97,8 +97,8 @@ namespace SELRERA.BLL.Repositories
                 var debtorBindExpr = ExpressionBuilder.GetEqualOrExpression<DebtorContactsDbModel>(
                         dc => dc.ContactId, removableGuids);
 
-                // Reads at most 100 link rows; debtors beyond that are not relinked by this pass.
-                var bindedDebtors = _conn.Select(debtorBindExpr, 100, transaction);
+                // Reads every link row of the contacts being removed, so each debtor gets relinked.
+                var bindedDebtors = _conn.Select(debtorBindExpr, int.MaxValue, transaction);
 
                 //Если должники были привязаны к отвязываемым контактам
                 //Получим их список
@@ -122,7 +122,7 @@ namespace SELRERA.BLL.Repositories
 
                     // Example: old links for debtors A, B and A, existing link for B with the
                     // surviving contact; this returns B, leaving A to be relinked.
-                    var mainDebtors = _conn.Select(moreExpression, 100, transaction);
+                    var mainDebtors = _conn.Select(moreExpression, int.MaxValue, transaction);
 
 
                     //Исправленный список должников, которые нам доступны для удаления
