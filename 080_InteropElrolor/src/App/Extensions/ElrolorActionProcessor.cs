@@ -38,7 +38,14 @@ namespace App.Extensions
         /// </summary>
         internal override async void DispatchActionAsync(string url, ElrolorActionController controller)
         {
-            await this.ExecuteActionAsync(url, controller);
+            try
+            {
+                await this.ExecuteActionAsync(url, controller);
+            }
+            catch (Exception ex)
+            {
+                Log.Error(ex);
+            }
         }
 
         /// <summary>
