@@ -567,6 +567,11 @@ namespace Interop.Elrolor.Controller.MessageActions.Messages.ReceivingCreditorDe
                     return false;
                 }
             }
+            else if (!await SetParticipantPickerFieldAsync(webView, "inn", creditor.INN))
+            {
+                Console.WriteLine("[ФЛ] не удалось ввести inn");
+                return false;
+            }
 
             var snilsUnknownLocator = EfrsbFieldLocator.BySelectors(
                 "publishers-office-person-picker search-checkbox[formcontrolname=\"snilsIsUnknown\"] .checkbox-rect");
