@@ -1175,9 +1175,11 @@ namespace Interop.Elrolor.Controller
             stringBuilder.Append(GetLongFoundation(efrsbMessageSettingsInfo, manProcRow, debtorRow, managerRow, true));
             stringBuilder.AppendLine().AppendLine();
 
-            // The nominative name without declension is the subject of "освобождается". Its parts
-            // are read without null checks.
-            string debtorNameNP = StringUtils.FullName(debtorRow.first_name, debtorRow.middle_name, debtorRow.last_name);
+            // The nominative name without declension is the subject of "освобождается". Missing
+            // parts are read as empty.
+            string debtorNameNP = StringUtils.FullName(debtorRow.Isfirst_nameNull() ? string.Empty : debtorRow.first_name,
+                                                       debtorRow.Ismiddle_nameNull() ? string.Empty : debtorRow.middle_name,
+                                                       debtorRow.Islast_nameNull() ? string.Empty : debtorRow.last_name);
             DeclensionFIOInfo debtorDeclension = DebtorDeclension.GetNameDeclension(debtorRow);
             DeclensionFIOInfo managerDeclension = ManagerDeclension.GetNameDeclension(managerRow);
             var debtorName = DeclensionExtensions.FormatFioInfoInCase(debtorDeclension, Padezh.Accusative).Trim();
@@ -1596,6 +1598,10 @@ namespace Interop.Elrolor.Controller
             if (manProcRow.deptor_id != Guid.Empty)
             {
                 debtorRow = DeptorBO.GetById(manProcRow.deptor_id).Deptor[0];
+            }
+            if (debtorRow == null || contactRow == null)
+            {
+                return sb.ToString();
             }
 
             string name = HRULE16;
