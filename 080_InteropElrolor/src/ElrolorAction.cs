@@ -62,8 +62,8 @@ namespace Interop.Elrolor
         }
 
         /// <summary>
-        /// Matches by case-insensitive substring and returns the first hit in manifest order, so a
-        /// name contained in another resource name can pick the wrong script. Returns an empty
+        /// Matches a whole dot-separated segment of the resource name, case-insensitively, and
+        /// returns the first hit in manifest order. Returns an empty
         /// string when nothing matches.
         /// </summary>
         public string GetCurActionScriptByType(string name)
@@ -73,7 +73,7 @@ namespace Interop.Elrolor
             string[] manifestResourceNames = executingAssembly.GetManifestResourceNames();
             foreach (string text in manifestResourceNames)
             {
-                bool flag = text.ToLower().IndexOf(name.ToLower()) != -1;
+                bool flag = text.Split('.').Any(s => string.Equals(s, name, StringComparison.OrdinalIgnoreCase));
                 if (flag)
                 {
                     return new StreamReader(executingAssembly.GetManifestResourceStream(text)).ReadToEnd();
