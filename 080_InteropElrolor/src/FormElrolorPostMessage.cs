@@ -148,7 +148,21 @@ namespace Interop.Elrolor
 
 		private bool IsSuccessfullPostMessageResult(string currentBrowserUrlString)
 		{
-			return currentBrowserUrlString.StartsWith(this.Controller.HostName) || currentBrowserUrlString == "about:blank";
+			if (currentBrowserUrlString == "about:blank")
+			{
+				return true;
+			}
+			string hostName = this.Controller.HostName;
+			if (!currentBrowserUrlString.StartsWith(hostName))
+			{
+				return false;
+			}
+			if (currentBrowserUrlString.Length == hostName.Length || hostName.EndsWith("/"))
+			{
+				return true;
+			}
+			char next = currentBrowserUrlString[hostName.Length];
+			return next == '/' || next == '?' || next == '#';
 		}
 
 
