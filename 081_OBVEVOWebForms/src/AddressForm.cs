@@ -116,7 +116,7 @@ namespace OBVEVO.WebForms
         public AddressForm(string addressModel, string licenseId = "")
         {
             InitializeComponent();
-            this.AutoScaleDimensions = new SizeF(400, 436);
+            this.AutoScaleDimensions = new SizeF(96F, 96F);
             this.AutoScaleMode = AutoScaleMode.Dpi;
 
             // Must be created before AddressModelString is assigned below, since the setter uses
