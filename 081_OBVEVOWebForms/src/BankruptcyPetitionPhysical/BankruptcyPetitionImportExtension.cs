@@ -1,5 +1,6 @@
 using System;
 using System.Web;
+using System.Globalization;
 
 namespace OBVEVO.WebForms.BankruptcyPetitionPhysical
 {
@@ -15,15 +16,19 @@ namespace OBVEVO.WebForms.BankruptcyPetitionPhysical
         public static bool TryGetMoney(this string s, out decimal result)
         {
             var moneyValue = s.GetMoneyString();
-            // Parsing uses the current culture, so the comma form is read as a decimal mark only
-            // where that culture uses a comma.
-            return decimal.TryParse(moneyValue, out result);
+            // Parsing uses the current culture's format with a comma as the decimal mark, so the
+            // comma form is read as a decimal mark in every culture.
+            var format = (NumberFormatInfo)NumberFormatInfo.CurrentInfo.Clone();
+            format.NumberDecimalSeparator = ",";
+            return decimal.TryParse(moneyValue, NumberStyles.Number, format, out result);
         }
 
         public static bool TryGetMoney(this string s, out double result)
         {
             var moneyValue = s.GetMoneyString();
-            return double.TryParse(moneyValue, out result);
+            var format = (NumberFormatInfo)NumberFormatInfo.CurrentInfo.Clone();
+            format.NumberDecimalSeparator = ",";
+            return double.TryParse(moneyValue, NumberStyles.Float | NumberStyles.AllowThousands, format, out result);
         }
     }
 }
