@@ -33,8 +33,9 @@ namespace OBVEVO.WebForms.BankruptcyPetitionPhysical.XMLSerialization
             settings.ConformanceLevel = ConformanceLevel.Document;
 
             var readerSettings = new XmlReaderSettings();
-            // Validation runs against an empty schema set, so only inline schemas or those found
-            // through schemaLocation hints take part.
+            // Validation runs against an empty schema set, so only inline schemas take part;
+            // schemaLocation hints are not resolved because no resolver is set.
+            readerSettings.XmlResolver = null;
             readerSettings.ValidationType = ValidationType.Schema;
             readerSettings.ValidationFlags |= System.Xml.Schema.XmlSchemaValidationFlags.ProcessInlineSchema;
             readerSettings.ValidationFlags |= System.Xml.Schema.XmlSchemaValidationFlags.ProcessSchemaLocation;
