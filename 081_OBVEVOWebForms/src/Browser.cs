@@ -40,7 +40,10 @@ namespace OBVEVO.WebForms
                 _log.Info("Количество браузеров: " + _browsersInstance.Count);
                 return _browsersInstance[index];
             }
-            _browsersInstance.Add(new WebBrowser());
+            while (_browsersInstance.Count < (index + 1))
+            {
+                _browsersInstance.Add(new WebBrowser());
+            }
             _log.Info("Количество браузеров: " + _browsersInstance.Count);
             return _browsersInstance[index];
         }
