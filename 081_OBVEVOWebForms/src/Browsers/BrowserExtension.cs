@@ -29,7 +29,7 @@ namespace OBVEVO.WebForms.Browsers
                 var value = String.Format("{0}({1});", function, argsString);
                 // WebBrowser has no InvokeScript of its own, so this resolves to the extension
                 // below, and the call runs inside its strict-mode wrapper.
-                return browser.InvokeScript(String.Format("{0}({1});", function, argsString));
+                return browser.InvokeScript(String.Format("return {0}({1});", function, argsString));
             }
             catch (Exception ex)
             {
