@@ -266,11 +266,19 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                     try
                     {
                         DMStatisticSender.Instance.SendStatistic(string.Empty, string.Empty, string.Empty, DMStatisticSections.SB_ImportFromFile);
-                        // Only IOException is caught; XML parsing or conversion errors from
+                        // Read, access and XML parsing errors are caught; conversion errors from
                         // ReadAndConvertFile propagate to the caller.
                         return ReadAndConvertFile(ofd.FileName);
                     }
                     catch (IOException exception)
+                    {
+                        Alert.Error("При загрузке данных из файла произошла ошибка", exception);
+                    }
+                    catch (XmlException exception)
+                    {
+                        Alert.Error("При загрузке данных из файла произошла ошибка", exception);
+                    }
+                    catch (UnauthorizedAccessException exception)
                     {
                         Alert.Error("При загрузке данных из файла произошла ошибка", exception);
                     }
