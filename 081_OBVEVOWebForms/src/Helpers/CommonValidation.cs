@@ -46,7 +46,7 @@ namespace OBVEVO.WebForms.Helpers
         /// </summary>
         public static bool IsValidKpp(this string kppString)
         {
-            var regex = new Regex(@"\d{4}[\dA-Z][\dA-Z]\d{3}");
+            var regex = new Regex(@"^\d{4}[\dA-Z][\dA-Z]\d{3}\z");
             return (regex.IsMatch(kppString));
         }
 
