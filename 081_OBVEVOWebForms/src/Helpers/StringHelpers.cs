@@ -28,7 +28,7 @@ namespace OBVEVO.WebForms.Helpers
 
             foreach (PropertyInfo prop in propInfo)
             {
-                Console.WriteLine("{0} = {1}", prop.Name, prop.GetValue(obj, null));
+                sb.AppendFormat("{0} = {1}", prop.Name, prop.GetValue(obj, null)).AppendLine();
             }
 
             sb.Append("}\"");
