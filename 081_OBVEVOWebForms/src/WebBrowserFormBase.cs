@@ -268,7 +268,7 @@ namespace OBVEVO.WebForms
             }
             catch (WebException exception)
             {
-                var resp = (HttpWebResponse)exception.Response;
+                using (var resp = (HttpWebResponse)exception.Response)
                 if (resp != null && resp.StatusCode != HttpStatusCode.OK)
                 {
                     status = resp.StatusCode;
