@@ -448,7 +448,12 @@ namespace OBVEVO.CaseBook
         public void Login(string user, string password)
         {
             if (_client != null)
-                _client.Close();
+            {
+                if (_client.State == CommunicationState.Faulted)
+                    _client.Abort();
+                else
+                    _client.Close();
+            }
 
             try
             {
