@@ -207,8 +207,10 @@ namespace OBVEVO.CaseBook
 
             foreach (var courtDoc in courtDocs)
             {
-                // The flag is set on every given document, even if the database update below
-                // fails; that failure is only logged.
+                if (!claimsDictionary.ContainsKey(courtDoc.CaseBookDocId)) continue;
+
+                // The flag is set on every given document that has claims, even if the database
+                // update below fails; that failure is only logged.
                 courtDoc.IsClaimsSaved = true;
                 
                 try
@@ -286,15 +288,14 @@ namespace OBVEVO.CaseBook
             // INN/OGRN this is the only duplicate check.
             if (creditorClaimsDs.CreditorClaim.Count > 0) return false;
 
-            // A contact and registry row are created before the court document is checked, so they
-            // remain even when the check below returns false.
-            var contactId = CaseBookContactBO.CreateContactWithoutInnOgrn(claim);
-            var registerRow = CaseBookCreditorRegistryBO.CreateRegistryFromCasebookData(claim, contactId);
-
             // Unlike the INN/OGRN path, the document is looked up by document id alone, without
             // the proceeding id.
             CourtDocumentsDS documents = CourtDocumentsBO.GetCourtDocumentByCaseBookId(claim.CasebookDocId);
             if (documents.CourtDocuments.Count == 0) return false;
+
+            // A contact and registry row are created only once the court document is found.
+            var contactId = CaseBookContactBO.CreateContactWithoutInnOgrn(claim);
+            var registerRow = CaseBookCreditorRegistryBO.CreateRegistryFromCasebookData(claim, contactId);
 
             var courtDoc = CourtDocumentsBO.GetCourtDocInfo(documents.CourtDocuments[0]);
             var docTypeName = courtDoc.Type.GetTypeNameById();
