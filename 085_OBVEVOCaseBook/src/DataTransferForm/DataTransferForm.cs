@@ -504,6 +504,14 @@ namespace OBVEVO.CaseBook.DataTransferForm
 
         private void OnDataTransferFinished(DataTransferResult transferResult)
         {
+            var finishedTransfer = dataTransfer;
+            dataTransfer = null;
+            if (finishedTransfer != null)
+            {
+                finishedTransfer.MessageSent -= OnMessageSent;
+                finishedTransfer.ErrorSent -= OnErrorSent;
+                finishedTransfer.DataTransferFinished -= OnDataTransferFinished;
+            }
             this.ShowFinishedAsync();
 
             if (closeOnSuccess && transferResult == DataTransferResult.OK || transferResult == DataTransferResult.Cancel)
