@@ -104,7 +104,7 @@ namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
 
             if (!sub.Isclaim_sumNull())
             {
-                ClaimSumPrevProc += Math.Round(sub.claim_sum / _divisor, _roundDecimals);
+                ClaimSumPrevProc += Math.Round(sub.claim_sum / _divisor, _roundDecimals, MidpointRounding.AwayFromZero);
             }
 
             var obj = new SubsidiaryModel
@@ -138,7 +138,7 @@ namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
 
             if (sub.СуммаТребований != null)
             {
-                ClaimSumPrevProc += Math.Round(sub.СуммаТребований.Value / _divisor, _roundDecimals);
+                ClaimSumPrevProc += Math.Round(sub.СуммаТребований.Value / _divisor, _roundDecimals, MidpointRounding.AwayFromZero);
             }
         }
     }
