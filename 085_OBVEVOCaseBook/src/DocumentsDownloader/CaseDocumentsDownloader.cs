@@ -161,7 +161,7 @@ namespace OBVEVO.CaseBook.DocumentsDownloader
                     if (ex is IOException || ex is UnauthorizedAccessException)
                     {
                         Exception innerException = null;
-                        string filePath = Path.Combine(saveDirectory, doc.FilePath);
+                        string filePath = Path.Combine(saveDirectory ?? string.Empty, doc.FilePath);
                         if (ex is UnauthorizedAccessException)
                         {
                             string msg = string.Format("Отказано в доступе к файлу {0}, возможно он используется другой программой.", filePath);
@@ -173,9 +173,8 @@ namespace OBVEVO.CaseBook.DocumentsDownloader
                         }
                         if (DocumentLoadFailed != null)
                             DocumentLoadFailed(this, new FileLoadFailedEventArgs(filePath, innerException));
-
-                        fileNotSavedOrNotLoaded.Add(doc);
                     }
+                    fileNotSavedOrNotLoaded.Add(doc);
                 }
             }
             _log.DebugFormat("Закончил загрузку документов по делу {0}.", caseNumber);
@@ -245,6 +244,7 @@ namespace OBVEVO.CaseBook.DocumentsDownloader
                     string errorMessage = string.Format("Не удалось загрузить документ {0} по причине разрыва соединения.\r\nПопробуйте загрузить его в следующий раз.", doc.Name);
                     Exception exception = new Exception(errorMessage, ex);
                     CaseBookImportExceptionCaught(this, new CaseBookImportExceptionEventArgs(exception));
+                    throw;
                 }
                 else
                 {
@@ -254,7 +254,10 @@ namespace OBVEVO.CaseBook.DocumentsDownloader
             catch (IOException ex)
             {
                 if (DocumentLoadFailed != null)
+                {
                     DocumentLoadFailed(this, new FileLoadFailedEventArgs(saveDir, ex));
+                    throw new Exception(ex.Message, ex);
+                }
                 else
                 {
                     throw;
