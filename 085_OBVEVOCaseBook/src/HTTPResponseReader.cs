@@ -26,8 +26,12 @@ namespace OBVEVO.CaseBook
             catch (WebException exception)
             {
                 // Response is null for errors without an HTTP reply such as timeouts or DNS
-                // failures, and then reading it throws.
+                // failures, and then there is no body or status to read.
                 var response = exception.Response as HttpWebResponse;
+                if (response == null)
+                {
+                    throw new BadResponseException(string.Empty, default(HttpStatusCode), exception.Message);
+                }
                 var answerText = ReadResponse(response);
                 throw new BadResponseException(answerText, response.StatusCode, exception.Message);
             }
