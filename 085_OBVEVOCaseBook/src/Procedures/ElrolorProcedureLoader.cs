@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Net;
 using Interop.Mimelio;
 using Interop.Mimelio.efrsb;
@@ -91,8 +92,8 @@ namespace OBVEVO.CaseBook.Procedures
             }
             catch (Exception ex)
             {
-                // Wraps everything else, including mapping errors such as a missing debtor or an
-                // empty case number list inside CreateProcedure.
+                // Wraps everything else, including any mapping errors raised inside
+                // CreateProcedure.
                 string errMsg = string.Format("Ошибка при загрузке процедур, причина: {0}", ex.Message);
                 throw new Exception(errMsg, ex);
             }
@@ -124,8 +125,8 @@ namespace OBVEVO.CaseBook.Procedures
         }
 
         /// <summary>
-        /// Only the first court case number is kept; Должник and Номера_судебных_дел are read
-        /// without null checks, so a procedure lacking them fails the whole load.
+        /// Only the first court case number is kept; a missing Должник leaves the debtor fields
+        /// null, and a missing or empty Номера_судебных_дел gives an empty case number.
         /// </summary>
         private Procedure CreateProcedure(Процедура p, string mngName, string mngInn)
         {
@@ -134,13 +135,13 @@ namespace OBVEVO.CaseBook.Procedures
                 IsActive = true,
                 ManagerName = mngName,
                 ManagerInn = mngInn,
-                DebtorName = p.Должник.Наименование,
-                Inn = p.Должник.ИНН,
-                Ogrn = p.Должник.ОГРН,
-                Snils = p.Должник.СНИЛС,
-                CaseNumber = p.Номера_судебных_дел[0],
+                DebtorName = p.Должник?.Наименование,
+                Inn = p.Должник?.ИНН,
+                Ogrn = p.Должник?.ОГРН,
+                Snils = p.Должник?.СНИЛС,
+                CaseNumber = p.Номера_судебных_дел?.FirstOrDefault() ?? string.Empty,
                 ProcedureTypeId = GetProcedureType(p.Тип_процедуры),
-                DebtorAddress = p.Должник.Адрес,
+                DebtorAddress = p.Должник?.Адрес,
                 InAma = false
             };
             // The first registry message date serves as the registration date; without it
