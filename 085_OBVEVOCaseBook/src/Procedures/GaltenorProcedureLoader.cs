@@ -215,11 +215,11 @@ namespace OBVEVO.CaseBook.Procedures
                 var debtorSide = card.Sides.FirstOrDefault(it => it.Category != null && it.Category.ToLower() == "должник" && it.Type == 1);
                 if (debtorSide == null)
                 {
-                    _ = card.Sides.FirstOrDefault(it => it.Category != null && it.Category.ToLower() == "должник");
+                    debtorSide = card.Sides.FirstOrDefault(it => it.Category != null && it.Category.ToLower() == "должник");
                 }
                 if (debtorSide == null)
                 {
-                    _ = card.Sides.FirstOrDefault(it => it.Category != null && it.Category.ToLower() == "ответчик");
+                    debtorSide = card.Sides.FirstOrDefault(it => it.Category != null && it.Category.ToLower() == "ответчик");
                 }
 
                 // The manager side is taken from the first manager in the set whose tax number
@@ -411,8 +411,8 @@ namespace OBVEVO.CaseBook.Procedures
         }
 
         /// <summary>
-        /// Both callers check Bancruptcy for null before calling in, and GetProcedures also checks
-        /// Debtor.
+        /// A card without a bankruptcy block or without its debtor gets "-" as the debtor's name
+        /// and tax number.
         /// </summary>
         private Procedure ProcedureFilling(ShortCaseInfo card, string managerName, string managerInn)
         {
@@ -426,9 +426,9 @@ namespace OBVEVO.CaseBook.Procedures
             };
             pro.ManagerName = ((!string.IsNullOrEmpty(managerName)) ? managerName : "не удалось определить");
             pro.ManagerInn = ((!string.IsNullOrEmpty(managerInn)) ? managerInn : "-");
-            pro.DebtorName = (card.Bancruptcy.Debtor != null) ? card.Bancruptcy.Debtor.Name : "-";
-            pro.Inn = ((card.Bancruptcy.Debtor != null) ? card.Bancruptcy.Debtor.Inn : "-");
-            pro.Ogrn = (card.Bancruptcy.Debtor != null) ? card.Bancruptcy.Debtor.Ogrn : string.Empty;
+            pro.DebtorName = (card.Bancruptcy?.Debtor != null) ? card.Bancruptcy.Debtor.Name : "-";
+            pro.Inn = ((card.Bancruptcy?.Debtor != null) ? card.Bancruptcy.Debtor.Inn : "-");
+            pro.Ogrn = (card.Bancruptcy?.Debtor != null) ? card.Bancruptcy.Debtor.Ogrn : string.Empty;
             pro.Snils = string.Empty;
             pro.CaseNumber = card.Number;
             pro.InAma = false;
