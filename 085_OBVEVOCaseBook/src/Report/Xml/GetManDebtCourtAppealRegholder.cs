@@ -706,7 +706,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                 // A total stored as an empty string leaves -1 in place, while a missing total or
                 // missing report data falls back to the count of claims included as of now; any
                 // other text must hold a whole number, or Convert.ToInt32 throws.
-                if (dataForBankrupt != null && dataForBankrupt.TotalReviewedClaim != string.Empty)
+                if (dataForBankrupt != null && !String.IsNullOrEmpty(dataForBankrupt.TotalReviewedClaim))
                 {
                     result.Всего_рассмотрено_заявленных_требований = Convert.ToInt32(dataForBankrupt.TotalReviewedClaim);
                 }
