@@ -315,6 +315,8 @@ namespace OBVEVO.CaseBook.Report.Xml
         public List<Субсидиарка> GetSubsidiaryInfo(ManagerProcedureDS.ManagerProcedureRow procedureInfo)
         {
             var subsidiary = new List<Субсидиарка>();
+            if (procedureInfo.IssubsidiaryNull() || string.IsNullOrEmpty(procedureInfo.subsidiary))
+                return subsidiary;
             var oJS = new JavaScriptSerializer();
             var data = oJS.Deserialize<List<SubsidiaryJson>>(procedureInfo.subsidiary);
             if (data != null && data.Count > 0)
