@@ -59,15 +59,16 @@ namespace OBVEVO.CaseBook.Utility
 
             // The path is relative, so the temporary archive goes under the current working
             // directory, not under extractDir.
-            string filePath = Path.Combine(TEMPDIR, ZIPFILENAME);
+            string tempDir = Path.Combine(TEMPDIR, Guid.NewGuid().ToString("N"));
+            string filePath = Path.Combine(tempDir, ZIPFILENAME);
 
-            CreateDirectoryIfNotExists(TEMPDIR);
+            CreateDirectoryIfNotExists(tempDir);
             SaveFile(downloadedZipStream, filePath);
             UnZipFile(filePath, extractDir);
 
             // Removes the temporary folder together with the saved archive once extraction has
             // finished.
-            if(Directory.Exists("tempZip")) Directory.Delete(TEMPDIR, true);
+            if(Directory.Exists(tempDir)) Directory.Delete(tempDir, true);
         }
 
         /// <summary>
