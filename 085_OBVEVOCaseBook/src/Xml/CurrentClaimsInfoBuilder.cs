@@ -342,7 +342,7 @@ namespace OBVEVO.CaseBook.Xml
                 }
 
                 if (p.Length == 2)
-                    dict.Add(p[0], p[1]);
+                    dict[p[0]] = p[1];
             }
 
             // Keys missing from the comment become empty strings, not null, so their elements are
@@ -405,12 +405,12 @@ namespace OBVEVO.CaseBook.Xml
                     },
                     Сумма_задолженности = !dr.IsSummNull() ? dr.Summ : 0,
                     Сумма_задолженности_текущая = GetDebtSummCurrent(dr),
-                    Дата_возникновения = !dr.IsDebtDateNull() ? dr.DebtDate.ToString() : null,
+                    Дата_возникновения = !dr.IsDebtDateNull() ? dr.DebtDate.ToString("dd.MM.yyyy") : null,
                     Основание = new Основание()
                     {
                         Вид_документа = !dr.Isdebt_document_reasonNull() ? dr.debt_document_reason : null,
                         Номер_документа = !dr.Isdebt_number_reasonNull() ? dr.debt_number_reason : null,
-                        Дата_документа = !dr.Isdebt_date_reasonNull() ? dr.debt_date_reason.ToString() : null
+                        Дата_документа = !dr.Isdebt_date_reasonNull() ? dr.debt_date_reason.ToString("dd.MM.yyyy") : null
                     },
                     Оценочная_стоимость = !dr.IsDebtValueNull() ? dr.DebtValue : 0,
                     Предъявлено = dr.has_request,
