@@ -28,7 +28,7 @@ namespace MIRENOR.API.Models
         /// <summary>
         /// Length and pattern checks skip null, so SNILS, INN and KPP stay optional.
         /// </summary>
-        [StringLength(11, MinimumLength = 11)]
+        [StringLength(14, MinimumLength = 11)]
         [RegularExpression(@"^\d{3}-?\d{3}-?\d{3} ?\d{2}$", ErrorMessage = "Неверный формат СНИЛС")]
         public string SNILS { get; set; }
 
