@@ -64,7 +64,7 @@ namespace GARTARO.MailMark.Data
             {
                 using (var transaction = _connection.BeginTransaction(IsolationLevel.ReadCommitted))
                 {
-                    var result = ExecuteReader(query, ReadAsMailMarkModel, new[] { idParam }, null)
+                    var result = ExecuteReader(query, ReadAsMailMarkModel, new[] { idParam }, transaction)
                         .FirstOrDefault();
                     transaction.Commit();
                     return result;
