@@ -39,7 +39,7 @@ namespace GARTARO.MassReport.Forms
         private Microsoft.Office.Interop.Word.Application _wordObject;
         /// <summary>
         /// Twenty permits, matching one Wait in the StartGeneration loop and one Release after each
-        /// PrintReportInWord task.
+        /// PrintReportInWord task, or for each report that never reaches printing.
         /// </summary>
         private SemaphoreSlim _reportSemaphore = new SemaphoreSlim(20, 20);
 
@@ -281,8 +281,9 @@ namespace GARTARO.MassReport.Forms
                     foreach (var report in reportList)
                     {
                         // Each report takes one of the 20 permits before its data is collected,
-                        // and the permit is given back only in the continuation of
-                        // PrintReportInWord. This caps how many reports can be waiting for the
+                        // and the permit is given back in the continuation of
+                        // PrintReportInWord, or at once if the report never reaches printing.
+                        // This caps how many reports can be waiting for the
                         // page to return print parameters at one time.
                         _reportSemaphore.Wait();
                         try
@@ -329,6 +330,7 @@ namespace GARTARO.MassReport.Forms
                             {
                                 _log.Debug($"По отчету номер {generationReportCount} не получилось собрать какие-то данные, пропускаем его");
                                 ProgressFormShowMessage($"Пропускаем отчет {report.DebtorName} ({report.ProcedureShortName})");
+                                _reportSemaphore.Release();
                                 // The page counts reports, so a skipped report must still advance
                                 // the counter or the page would wait for it.
                                 PlusReportNumber();
@@ -336,6 +338,7 @@ namespace GARTARO.MassReport.Forms
                         }
                         catch (IOException)
                         {
+                            _reportSemaphore.Release();
                             // Losing storage access ends the whole run: the loop stops, and the
                             // page gets no success call for this operation.
                             breakGen = true;
@@ -345,6 +348,7 @@ namespace GARTARO.MassReport.Forms
                         }
                         catch (UnauthorizedAccessException)
                         {
+                            _reportSemaphore.Release();
                             breakGen = true;
                             ProgressFormClose();
                             ShowMessage("У пользователя не хватает прав на запись в файловое хранилище. Формирование отчетов невозможно.");
@@ -355,6 +359,7 @@ namespace GARTARO.MassReport.Forms
                             // Any other error only skips this report. The page counter is still
                             // advanced so the page's count stays in step with the list.
                             _log.Error($"По отчету номер {generationReportCount} произошла ошибка: {ex.Message}", ex);
+                            _reportSemaphore.Release();
                             PlusReportNumber();
                         }
                         finally
