@@ -52,8 +52,6 @@ namespace GARTARO.MassReport.Forms.Forms
             var task = Task.Run(() => _controllerProvider.OpenFileExplorer(this));
             task.ContinueWith(t =>
             {
-                // The continuation is not posted to the UI thread; setting Cursor and Enabled here
-                // touches the form from a pool thread.
                 AllowFormActions(true);
                 if (!t.IsFaulted)
                 {
@@ -187,6 +185,13 @@ namespace GARTARO.MassReport.Forms.Forms
 
         private void AllowFormActions(bool enable)
         {
+            if (InvokeRequired)
+            {
+                if (!IsDisposed)
+                    BeginInvoke(new Action<bool>(AllowFormActions), enable);
+                return;
+            }
+
             var result = this;
             if (result != null)
             {
