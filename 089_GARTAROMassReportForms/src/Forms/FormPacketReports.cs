@@ -221,6 +221,12 @@ namespace GARTARO.MassReport.Forms.Forms
         #region Приватные
         private void AllowFormActions(bool enable)
         {
+            if (InvokeRequired)
+            {
+                if (!IsDisposed)
+                    BeginInvoke(new Action<bool>(AllowFormActions), enable);
+                return;
+            }
             var result = this;
             if (result != null)
             {
