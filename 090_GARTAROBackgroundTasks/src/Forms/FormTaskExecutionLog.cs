@@ -121,10 +121,12 @@ namespace GARTARO.BackgroundTasks.Forms
         }
 
         /// <summary>
-        /// Copies the whole log, not the selection. An empty log makes Clipboard.SetText throw.
+        /// Copies the whole log, not the selection. An empty log copies nothing.
         /// </summary>
         private void btnSave_Click(object sender, EventArgs e)
         {
+            if (string.IsNullOrEmpty(textTaskExecutionLog.Text))
+                return;
             Clipboard.SetText(textTaskExecutionLog.Text);
         }
     }
