@@ -98,9 +98,7 @@ namespace GARTARO.EFRSB.DB.DAO
 
 		/// <summary>
 		/// Writes only rows in Added state through the data adapter; if there are none, the
-		/// database is not touched. The adapter also holds the other commands, so rows in other
-		/// states in the same dataset are handled by whatever Update and Delete commands it
-		/// currently has.
+		/// database is not touched. Rows in other states in the same dataset are left as they are.
 		/// </summary>
 		public void DoInsertCommand(EfrsbDemandDS ds, IDbTransaction tr = null)
 		{
@@ -117,7 +115,7 @@ namespace GARTARO.EFRSB.DB.DAO
 					var addedRows = ds.EfrsbDemand.GetChanges(DataRowState.Added);
 					if (addedRows != null)
 					{
-						da.Update(ds);
+						((System.Data.Common.DbDataAdapter)da).Update(ds.EfrsbDemand.Select("", "", DataViewRowState.Added));
 					}
 				}
 			}
@@ -338,7 +336,7 @@ namespace GARTARO.EFRSB.DB.DAO
 					var updatedRows = ds.EfrsbDemand.GetChanges(DataRowState.Modified);
 					if (updatedRows != null)
 					{
-						da.Update(ds);
+						((System.Data.Common.DbDataAdapter)da).Update(ds.EfrsbDemand.Select("", "", DataViewRowState.ModifiedCurrent));
 					}
 				}
 			}
