@@ -16,7 +16,7 @@ namespace GARTARO.PacketRequest.Core.DebtorSpouse
                 GetAboutWhoRequest(requestInfo, result);
                 // Stops early once every flag that can only turn on is set; further requests could
                 // not change the result.
-                if (result.HasDebtor && result.HasSpouse && result.HasManySpouses && result.HasMoreThenOneExSpouse)
+                if (result.HasDebtor && result.HasSpouse && result.HasCurrentSpouse && result.HasManySpouses && result.HasMoreThenOneExSpouse)
                     break;
             }
             return result;
@@ -67,9 +67,9 @@ namespace GARTARO.PacketRequest.Core.DebtorSpouse
                     aboutWhoRequest.HasManySpouses = (aboutWhoRequest.HasCurrentSpouse && aboutWhoRequest.HasExSpouse) || aboutWhoRequest.HasMoreThenOneExSpouse;
                 }
 
-                // Same early exit as the multi-request loop; HasCurrentSpouse is not part of it,
-                // so a list can stop before a later current spouse is seen.
-                if (aboutWhoRequest.HasDebtor && aboutWhoRequest.HasSpouse && aboutWhoRequest.HasManySpouses && aboutWhoRequest.HasMoreThenOneExSpouse)
+                // Same early exit as the multi-request loop; it includes HasCurrentSpouse,
+                // so a list does not stop before a later current spouse is seen.
+                if (aboutWhoRequest.HasDebtor && aboutWhoRequest.HasSpouse && aboutWhoRequest.HasCurrentSpouse && aboutWhoRequest.HasManySpouses && aboutWhoRequest.HasMoreThenOneExSpouse)
                     break;
             }
             return aboutWhoRequest;
