@@ -128,7 +128,8 @@ namespace GARTARO.PacketRequest.Core.DebtorSpouse
         {
             // The extension is lower-cased before the existence check, so it matches the file that
             // will be written.
-            string resultFileName = Path.ChangeExtension(fileName, saveToPathInfo.Extension.ToLower());
+            string extension = saveToPathInfo.Extension.ToLower();
+            string resultFileName = fileName + (extension.StartsWith(".") ? extension : "." + extension);
             return Path.Combine(saveToPathInfo.PathToSave, resultFileName);
         }
 
