@@ -46,12 +46,12 @@ namespace GARTARO.PacketRequest.Core.MeasuresText
 
                 if (aboutWhoRequest.HasExSpouse)
                 {
-                    if (aboutWhoRequest.HasCurrentSpouse)
+                    if (aboutWhoRequest.HasCurrentSpouse && aboutWhoRequest.HasDebtor)
                         measureText += " и";
 
                     if (aboutWhoRequest.HasDebtor)
                         measureText += isSpouseMale ? " ee " : " его ";
-                    else
+                    else if (aboutWhoRequest.HasCurrentSpouse)
                         measureText += ", а также в отношении ";
 
                     measureText += GetSpouseText(false, isSpouseMale, aboutWhoRequest.HasMoreThenOneExSpouse,
