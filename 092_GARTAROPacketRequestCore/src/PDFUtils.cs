@@ -150,7 +150,8 @@ namespace GARTARO.PacketRequest.Core
                     // Картинку в объект класса Image в iTextSharp
                     Image image = Image.GetInstance(imgFileName);
                     // Контроль размеров картинки, чтобы установилась определённой ширины
-                    image.ScaleToFit(document.PageSize.Width, document.PageSize.Height);
+                    image.ScaleToFit(document.PageSize.Width - document.LeftMargin - document.RightMargin,
+                        document.PageSize.Height - document.TopMargin - document.BottomMargin);
                     // Настраиваем позиционирование по центру
                     image.Alignment = Image.ALIGN_CENTER;
                     // Добавляем новую страницу перед добавлением текста
