@@ -121,6 +121,7 @@ namespace GARTARO.PacketRequest.Core
 			DocumentNameHelper.DateTimeNow = _bridge.DateTimeNow;
 			DocumentNameHelper.PrepareFolderPath(saveToPathInfo);
 
+			generationLogCallback = generationLogCallback ?? (_ => { });
 			generationLogCallback("Формируем html файлы...");
 			var shortProcedureName = DocumentNameHelper.GetShortProcedureName(_managerProcedureDAO.GetManagerProcedureById(_bridge.ManProcId));
 			var documentsDictionary = DocumentNameHelper.GetDocFileNameToContent(debtor, requestsInfoArray, saveToPathInfo, shortProcedureName, headerForWord, styles);
@@ -144,6 +145,7 @@ namespace GARTARO.PacketRequest.Core
 		protected IEnumerable<string> SaveDocuments(IDictionary<string, string> documentsDictionary, string pathToSave,
 			string extension, bool saveAsOne, bool isAttachManagerSign, Action<string> generationLogCallback = null)
 		{
+			generationLogCallback = generationLogCallback ?? (_ => { });
 			try
 			{
 				if (string.IsNullOrWhiteSpace(extension))
@@ -255,6 +257,7 @@ namespace GARTARO.PacketRequest.Core
 			{
 				_bridge.Alert_ErrorMessage(err);
 				_log.Error("Возникла ошибка при формировании Zip-архива для отправки через сервис \"Отправка\" Почты России", err);
+				return false;
 			}
 
 			return true;
@@ -592,7 +595,7 @@ namespace GARTARO.PacketRequest.Core
 
 				// A backup of the request PDF is taken just before it is overwritten, so the catch
 				// block can restore it if the copy fails partway.
-				tmpPathMergeBenefits = Path.Combine(Path.GetTempPath(), "doc_backup.pdf");
+				tmpPathMergeBenefits = Path.Combine(Path.GetTempPath(), "doc_backup_" + Guid.NewGuid().ToString("N") + ".pdf");
 				File.Copy(packetRequestDocPDFPath, tmpPathMergeBenefits);
 
 				File.Copy(tmpPath, packetRequestDocPDFPath, true);
