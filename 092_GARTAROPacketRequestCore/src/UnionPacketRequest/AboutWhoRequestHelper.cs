@@ -52,8 +52,8 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
         {
             AboutWhoRequest aboutWhoRequest = new AboutWhoRequest();
 
-            // The result is the OR of every request's flags. HasCurrentSpouse and HasExSpouse are
-            // not in the stop condition, because the required flags already imply a spouse exists.
+            // The result is the OR of every request's flags. HasExSpouse is not in the stop
+            // condition, because HasMoreThenOneExSpouse already implies it.
             foreach (RequestInfo requestInfo in requestsInfoArray)
             {
                 AboutWhoRequest tmpAWR = GetAboutWhoRequest(requestInfo);
@@ -62,7 +62,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
                 // если нужные нам типы есть, то прерываем работу метода
                 if (aboutWhoRequest.HasDebtor && aboutWhoRequest.HasSpouse && aboutWhoRequest.HasManySpouses
                                               && aboutWhoRequest.HasMoreThenOneExSpouse && aboutWhoRequest.HasChild
-                                              && aboutWhoRequest.MoreThenOneChild)
+                                              && aboutWhoRequest.MoreThenOneChild && aboutWhoRequest.HasCurrentSpouse)
                 {
                     break;
                 }
@@ -144,7 +144,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
                 // если нужные нам типы есть, то прерываем работу метода
                 if (aboutWhoRequest.HasDebtor && aboutWhoRequest.HasSpouse && aboutWhoRequest.HasManySpouses
                     && aboutWhoRequest.HasMoreThenOneExSpouse && aboutWhoRequest.HasChild
-                    && aboutWhoRequest.MoreThenOneChild)
+                    && aboutWhoRequest.MoreThenOneChild && aboutWhoRequest.HasCurrentSpouse)
                 {
                     break;
                 }
