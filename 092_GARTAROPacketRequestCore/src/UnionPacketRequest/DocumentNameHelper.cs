@@ -437,7 +437,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
                 // block before the extension that equals today's date gets "_i" added; any other
                 // number is replaced by i. Replace on the extension string changes every
                 // occurrence in the path, not just the last.
-                localFilePath = !regex.IsMatch(localFilePath) || (regex.Match(localFilePath).Value ?? "") == (DateTimeNow.ToString(DATE_FORMAT) ?? "")
+                localFilePath = !regex.IsMatch(localFilePath) || (regex.Match(localFilePath).Value ?? "") == ("_" + DateTimeNow.ToString(DATE_FORMAT))
                     ? localFilePath.Replace(extension, string.Format("_{0}{1}", i, extension))
                     : regex.Replace(localFilePath, string.Format("_{0}", i));
             }
