@@ -499,11 +499,12 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             var result = _bridge.FindContactFromMimelio(query);
             // The sliding expiration keeps an entry for 30 seconds after its last read. A query
             // that is repeated within that time does not reach the bridge again.
-            _mimelioCache.Add(key, result,
-                new System.Runtime.Caching.CacheItemPolicy
-                {
-                    SlidingExpiration = MIMELIO_LIFE_TIME
-                });
+            if (result != null)
+                _mimelioCache.Add(key, result,
+                    new System.Runtime.Caching.CacheItemPolicy
+                    {
+                        SlidingExpiration = MIMELIO_LIFE_TIME
+                    });
             return result;
         }
 
@@ -718,7 +719,7 @@ namespace GARTARO.PacketRequest.Core.UnionPacketRequest
             {
                 // This selects spouses with a death date and a death document path.
                 Func<SpouseInfo, bool> getBySpouseDeathStatus =
-                    (s) => s.DeathInfo.DeathDate.HasValue && !string.IsNullOrEmpty(s.DeathInfo.DocFilePath);
+                    (s) => s.DeathInfo != null && s.DeathInfo.DeathDate.HasValue && !string.IsNullOrEmpty(s.DeathInfo.DocFilePath);
                 Func<SpouseInfo, string> getFileNameFunc = (s) =>
                 {
                     if (s.DeathInfo != null && !string.IsNullOrEmpty(s.DeathInfo.DocFilePath))
