@@ -18,14 +18,14 @@ namespace OBVEVO.Domain.Converters.JsonConverters {
 			if(reader.TokenType == JsonToken.StartObject) {
 				JObject obj = JObject.Load(reader);
 
-				// Only the "is_structured" flag picks the subtype; no other fields are read into
-				// the returned object.
+				// Only the "is_structured" flag picks the subtype; the remaining fields are then
+				// read into the returned object.
 				if(obj != null && obj.ContainsKey("is_structured")) {
 					// The cast throws if the flag is present but not convertible to bool.
 					var isStructured = (bool)obj["is_structured"];
-					if(isStructured)
-						return new BankStructured();
-					return new BankNonStructured();
+					BankRequisites result = isStructured ? (BankRequisites)new BankStructured() : new BankNonStructured();
+					serializer.Populate(obj.CreateReader(), result);
+					return result;
 				}
 			}
 
