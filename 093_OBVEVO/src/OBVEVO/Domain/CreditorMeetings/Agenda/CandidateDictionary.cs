@@ -17,9 +17,10 @@ namespace OBVEVO.Domain.CreditorMeetings.Agenda {
 			if(other == null)
 				return -1;
 
-			// Zip pairs entries by enumeration order and stops at the shorter dictionary, so only
-			// keys are compared and a different count of entries can still yield 0.
-			var isEqual = this.Zip(other, (first, second) => first.Key.Equals(second.Key)).All(_ => _);
+			// Entries are matched by key; the counts must agree and the candidate arrays are
+			// compared element by element.
+			var isEqual = this.Count == other.Count && this.All(pair => other.TryGetValue(pair.Key, out var candidates)
+				&& (ReferenceEquals(pair.Value, candidates) || (pair.Value != null && candidates != null && pair.Value.SequenceEqual(candidates))));
 			if(!isEqual)
 				return -1;
 
