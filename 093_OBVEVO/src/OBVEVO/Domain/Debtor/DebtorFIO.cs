@@ -43,11 +43,11 @@ namespace OBVEVO.Domain.Debtor
             return ((DebtorFIO)obj).ToString() == this.ToString();
         }
         /// <summary>
-        /// Throws if any part was set to null, while Equals would still work.
+        /// Hashes the joined string, so it agrees with Equals.
         /// </summary>
         public override int GetHashCode()
         {
-            return this.Lastname.GetHashCode() + this.Middlename.GetHashCode() + this.Firstname.GetHashCode();
+            return this.ToString().GetHashCode();
         }
     }
 }
