@@ -190,8 +190,8 @@ namespace OBVEVO.Domain.Debtor
         /// </summary>
         public bool Equals(Spouse spouse)
         {
-            // A null argument or a null Marriage or Passport on this instance throws inside the
-            // block and ends up as false rather than an exception.
+            // A null argument throws inside the block and ends up as false rather than an
+            // exception.
             try
             {
                 if (LastName != spouse.LastName)
@@ -229,9 +229,8 @@ namespace OBVEVO.Domain.Debtor
                     return false;
                 }
 
-                // A null Marriage here throws and is reported as not equal through the catch, even
-                // when the other side's Marriage is null too.
-                if (!Marriage.Equals(spouse.Marriage))
+                // Both null counts as equal; a null on only one side counts as a difference.
+                if (Marriage != null ? !Marriage.Equals(spouse.Marriage) : spouse.Marriage != null)
                 {
                     return false;
                 }
@@ -256,9 +255,9 @@ namespace OBVEVO.Domain.Debtor
                     return false;
                 }
 
-                // A null Passport on this side throws and ends up as false; a null Passport on the
-                // other side is handled inside SpousePassport.Equals, which also returns false.
-                if (!Passport.Equals(spouse.Passport))
+                // Both null counts as equal; a null Passport on only the other side is handled
+                // inside SpousePassport.Equals, which returns false.
+                if (Passport != null ? !Passport.Equals(spouse.Passport) : spouse.Passport != null)
                 {
                     return false;
                 }
