@@ -94,10 +94,10 @@ namespace OBVEVO.Domain.Efrsb.CreditorSelectForEfsrb
                 result.AppendFormat("{0}", LastName.Trim());
 
             if (!string.IsNullOrEmpty(FirstName))
-                result.Append(" " + FirstName.Trim() + ".");
+                result.Append(" " + FirstName.Trim());
 
             if (!string.IsNullOrEmpty(MiddleName))
-                result.Append(" " + MiddleName.Trim() + ".");
+                result.Append(" " + MiddleName.Trim());
             
             return result.ToString();
         }
