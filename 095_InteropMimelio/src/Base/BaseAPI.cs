@@ -36,9 +36,8 @@ namespace Interop.Mimelio.Base
 
     protected virtual string GetUrl()
     {
-      // Builds from the constant, not from Server, so a server passed to the constructor does not
-      // change this result.
-      return string.Format("{0}/", (object) SERVER_URL);
+      // Builds from Server, so a server passed to the constructor is used.
+      return string.Format("{0}/", (object) this.Server);
     }
 
     protected virtual string SendRequest(string url, string query)
