@@ -89,6 +89,8 @@ namespace Interop.Mimelio.MimelioClient.Model
             // non-empty part in this array.
             string[] addrOrder = { PostIndex, District, Region, Area, City, Street, House, Block, Flat };
             char[] trimChar = { ' ', ',' };
+            // End of the part last cut from FullAddress, so the next part is looked for after it.
+            int end = -1;
             #region Addr construction logic
             if (!string.IsNullOrEmpty(Street))
             {
@@ -110,7 +112,7 @@ namespace Interop.Mimelio.MimelioClient.Model
                     string ePart = addrOrder[hId];
                     // StrTo returns the text between the previous part and the end of House, e.g.
                     // FullAddress "ул Ленина, д 5", Street "ул Ленина", House "5" gives ", д 5".
-                    string inPart = StrTo(FullAddress, ePart, House);
+                    string inPart = StrTo(FullAddress, ePart, House, ref end);
                     aAddr.Append(inPart);
                 }
                 else
@@ -134,7 +136,7 @@ namespace Interop.Mimelio.MimelioClient.Model
                 {
                     //If InWord which stays before Block is not null - find if full addr contains Block and add this
                     string ePart = addrOrder[bId];
-                    string inPart = StrTo(FullAddress, ePart, Block);
+                    string inPart = StrTo(FullAddress, ePart, Block, ref end);
                     aAddr.Append(inPart);
                 }
                 else
@@ -149,7 +151,7 @@ namespace Interop.Mimelio.MimelioClient.Model
             if (!string.IsNullOrEmpty(Flat))
             {
                 //First find InPart "Flat" position
-                int fId = FindNotNull(addrOrder, Flat) - 1;
+                int fId = Array.LastIndexOf(addrOrder, Flat) - 1;
                 while (fId >= 0 && string.IsNullOrEmpty(addrOrder[fId]))
                 {
                     fId--;
@@ -158,7 +160,7 @@ namespace Interop.Mimelio.MimelioClient.Model
                 {
                     //If InWord which stays before Flat is not null - find if full addr contains Flat and add this
                     string ePart = addrOrder[fId];
-                    string inPart = StrTo(FullAddress, ePart, Flat);
+                    string inPart = StrTo(FullAddress, ePart, Flat, ref end);
                     aAddr.Append(inPart);
                 }
                 else
@@ -177,8 +179,10 @@ namespace Interop.Mimelio.MimelioClient.Model
         }
         /// <summary>
         /// Функция возвращает часть строки <paramref name="a"/> после последнего вхождения строки <paramref name="e"/>, стоящего перед последним вхождением <paramref name="i"/>, до конца этого вхождения <paramref name="i"/>
+        /// When <paramref name="end"/> holds the end of the part cut before, the text starts there instead, and
+        /// <paramref name="end"/> then moves to the end of <paramref name="i"/>.
         /// </summary>
-        private string StrTo(string a, string e, string i)
+        private string StrTo(string a, string e, string i, ref int end)
         {
             if (string.IsNullOrEmpty(a))
             {
@@ -204,10 +208,17 @@ namespace Interop.Mimelio.MimelioClient.Model
             {
                 return i;
             }
-            int eIndex = ePos + e.Length;
+            int eIndex = end >= 0 ? end : ePos + e.Length;
+            // Ends at the first i after e, so a later part containing i is not taken in.
+            int firstPos = a.IndexOf(i, eIndex);
+            if (firstPos < 0)
+            {
+                return i;
+            }
+            end = firstPos + i.Length;
 
             // Yields the text after e up to and including i.
-            return a.Substring(eIndex, iIndex - eIndex);
+            return a.Substring(eIndex, end - eIndex);
         }
         /// <summary>
         /// Поиск положения str в массиве строк массив. Возвращает позицию найденной строки в массиве массив, если строка не найдена, возвращает -1.
