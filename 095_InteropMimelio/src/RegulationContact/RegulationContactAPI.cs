@@ -84,17 +84,17 @@ namespace Interop.Mimelio.RegulationContact
                 string url = string.Format("{0}/{1}", GetUrl(), sendCorrectData);
                 string path = string.Format("/?token={0}", this.Token);
                 StringBuilder requestString = new StringBuilder();
-                // Fields are joined into a form body with their values inserted as given. ver
+                // Fields are joined into a form body with their values URL-encoded. ver
                 // always comes last, so it has no trailing ampersand.
-                requestString.AppendFormat("type={0}&", type);
-                requestString.AppendFormat("title={0}&", title);
-                requestString.AppendFormat("address={0}&", address);
+                requestString.AppendFormat("type={0}&", WebUtility.UrlEncode(type));
+                requestString.AppendFormat("title={0}&", WebUtility.UrlEncode(title));
+                requestString.AppendFormat("address={0}&", WebUtility.UrlEncode(address));
                 // Json.NET honours DataContract, so only DataMember properties are sent, under
                 // their Name values.
-                requestString.AppendFormat("debtor={0}&", JsonConvert.SerializeObject(debtor));
-                requestString.AppendFormat("au={0}&", JsonConvert.SerializeObject(manager));
-                requestString.AppendFormat("uid={0}&", uid);
-                requestString.AppendFormat("inn={0}&", inn);
+                requestString.AppendFormat("debtor={0}&", WebUtility.UrlEncode(JsonConvert.SerializeObject(debtor)));
+                requestString.AppendFormat("au={0}&", WebUtility.UrlEncode(JsonConvert.SerializeObject(manager)));
+                requestString.AppendFormat("uid={0}&", WebUtility.UrlEncode(uid));
+                requestString.AppendFormat("inn={0}&", WebUtility.UrlEncode(inn));
                 requestString.AppendFormat("ver={0}", Version);
                 return this.SendRequest(url, path, requestString.ToString());
             }
@@ -126,7 +126,7 @@ namespace Interop.Mimelio.RegulationContact
                 string url = string.Format("{0}/{1}", GetUrl(), requestOrgRegltn);
                 string path = string.Format("/?token={0}", this.Token);
                 StringBuilder requestString = new StringBuilder();
-                requestString.AppendFormat("debtor={0}&", JsonConvert.SerializeObject(debtor));
+                requestString.AppendFormat("debtor={0}&", WebUtility.UrlEncode(JsonConvert.SerializeObject(debtor)));
                 requestString.AppendFormat("ver={0}", Version);
                 return this.SendRequest(url, path, requestString.ToString());
             }
@@ -159,7 +159,7 @@ namespace Interop.Mimelio.RegulationContact
                 // rather than in the body.
                 string path = string.Format("/?token={0}&type={1}", this.Token, type);
                 StringBuilder requestString = new StringBuilder();
-                requestString.AppendFormat("debtor={0}&", JsonConvert.SerializeObject(debtor));
+                requestString.AppendFormat("debtor={0}&", WebUtility.UrlEncode(JsonConvert.SerializeObject(debtor)));
                 requestString.AppendFormat("ver={0}", Version);
                 return this.SendRequest(url, path, requestString.ToString());
             }
