@@ -8,7 +8,7 @@ namespace GARTARO.UserPermission.CommandRules.CreditorMeeting
     /// <summary>
     /// Проверка доступа к обработкам собрания работников
     /// </summary>
-    [CommandRule("DeleteCreditorMeeting")]
+    [CommandRule("DeleteWorkerMeeting")]
     internal class DeleteWorkerMeetingCommandRule : CommandRule
     {
         #region Проверка доступов
