@@ -137,7 +137,7 @@ namespace GARTARO.UserPermission
             catch (Exception e)
             {
                 _log.ErrorFormat("Ошибка при проверке прав доступа на выполнение операции {0} пользователем {1}: {2}", operation,
-                    user.Login, e);
+                    user?.Login??"null", e);
                 return false;
             }
             
