@@ -170,9 +170,9 @@ namespace OBVEVO.Reports.CS.ReportLib
 				if (_IsInterrupted()) { return; }
 				_controller.DoStep();
 
-				if(!Config.TheInstance.SilenceMode)
+				if(!Config.TheInstance.SilenceMode || dstFileName != String.Empty)
 				{
-					_veditor.ShowDocument = showDocument;
+					_veditor.ShowDocument = showDocument && !Config.TheInstance.SilenceMode;
 					_veditor.OpenHtml(tmp_xhtm_file_name, dstFileName, this._document.Name);
 				}
 
