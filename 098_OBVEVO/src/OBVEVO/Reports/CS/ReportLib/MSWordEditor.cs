@@ -589,20 +589,22 @@ namespace OBVEVO.Reports.CS.ReportLib
                 wt.Item(numTable).Cell(row, columns).Borders.Item(Wrd.WdBorderType.wdBorderRight).LineStyle = Wrd.WdLineStyle.wdLineStyleSingle;
                 wt.Item(numTable).Cell(row, columns).Borders.Item(Wrd.WdBorderType.wdBorderBottom).LineStyle = Wrd.WdLineStyle.wdLineStyleSingle;
                 wt.Item(numTable).Cell(row, columns).BottomPadding = 2.25f;
-                // Padding is also set on the row below. This needs a next row, so a bordered cell
-                // in the last row depends on Word accepting row + 1.
-                wt.Item(numTable).Cell(row + 1, columns).TopPadding = 2.25f;
+                // Padding is also set on the row below when the table has one.
+                if (row < wt.Item(numTable).Rows.Count)
+                    wt.Item(numTable).Cell(row + 1, columns).TopPadding = 2.25f;
             }
             else if (cell.DrawingLine)
             {
                 wt.Item(numTable).Cell(row, columns).Borders.Item(Wrd.WdBorderType.wdBorderBottom).LineStyle = Wrd.WdLineStyle.wdLineStyleSingle;
                 wt.Item(numTable).Cell(row, columns).BottomPadding = 7f;
-                wt.Item(numTable).Cell(row + 1, columns).TopPadding = 7f;
+                if (row < wt.Item(numTable).Rows.Count)
+                    wt.Item(numTable).Cell(row + 1, columns).TopPadding = 7f;
             }
             else if (cell.DrawingWithoutLines) //сильно для заголовка серый прямоугольник, горизонтальный текст
             {
                 wt.Item(numTable).Cell(row, columns).BottomPadding = 2.25f;
-                wt.Item(numTable).Cell(row + 1, columns).TopPadding = 2.25f;
+                if (row < wt.Item(numTable).Rows.Count)
+                    wt.Item(numTable).Cell(row + 1, columns).TopPadding = 2.25f;
             }
             else
             {
