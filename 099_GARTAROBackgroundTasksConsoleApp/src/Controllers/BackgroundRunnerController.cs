@@ -40,9 +40,11 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
         {
             var reportList = JsonConvert.DeserializeObject<GenerationReportAU>(backgroundTasksInfo.TaskOperationJson);
 
-            // This connection is shared by every procedure in the run through one DAO and is not
-            // disposed here.
+            // This connection is shared by every procedure in the run through one DAO and is
+            // disposed when the run ends.
             var connection = DbConnectionUtils.GetConnectionByConfig();
+            try
+            {
 
             if (connection.State != ConnectionState.Open)
             {
@@ -85,6 +87,11 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Controllers
             {
                 backgroundTasksInfo.AddTaskDetail("Все отчеты были пропущены или завершились с ошибкой");
                 throw new BackgroundTasksAllSkippedException("Все отчеты были пропущены или завершились с ошибкой");
+            }
+            }
+            finally
+            {
+                connection.Dispose();
             }
         }
 
