@@ -242,8 +242,9 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Operations
 
                 // An existing report may have been made read-only by ChangeDocumentEditability.
                 // Deleting it first avoids depending on the overwrite flag of File.Copy.
-                if ( File.Exists( path ) )
+                if ( File.Exists( path ) && File.Exists( tempPath ) )
                 {
+                    File.SetAttributes( path, FileAttributes.Normal );
                     File.Delete( path );
                 }
 
@@ -615,11 +616,12 @@ namespace GARTARO.BackgroundTasks.ConsoleApp.Core.Operations
                             if ( GetSignImageCacheData(printParams) != null )
                             {
                                 using ( Stream stream = new MemoryStream( GetSignImageCacheData(printParams) ) )
+                                using ( Image source = Image.FromStream( stream ) )
                                 {
-                                    // The stream is disposed right after decoding, while the Image
-                                    // still depends on it. The later Save therefore depends on
-                                    // GDI+ tolerating a closed stream.
-                                    image = Image.FromStream( stream );
+                                    // The decoded image is copied into a Bitmap that does not
+                                    // depend on the stream, so the later Save works after the
+                                    // stream is disposed.
+                                    image = new Bitmap( source );
                                 }
                             }
                         }
