@@ -157,7 +157,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report
         {
             if (string.IsNullOrEmpty(dateTimeString))
                 return "";
-            if (DateTime.TryParseExact(dateTimeString, expectedFormat, ruRU, DateTimeStyles.AllowLeadingWhite, out DateTime dateA))
+            if (DateTime.TryParseExact(dateTimeString, expectedFormat.Replace("/", "'/'"), ruRU, DateTimeStyles.AllowLeadingWhite, out DateTime dateA))
             {
                 return dateA.ToString("dd.MM.yyyy");
             } else
@@ -824,8 +824,8 @@ namespace GARTARO.FnsReportPreviewPersonal.Report
                 {
                     ФайлДокументОтчетАУСвРазмТреб fnsSpecInfoClaim = new ФайлДокументОтчетАУСвРазмТреб();
                     fnsSpecInfoClaim.ОчерУпл = crrCases;
-                    fnsSpecInfoClaim.ПрЗалог = ФайлДокументОтчетАУСвРазмТребПрЗалог.Item1;
-                    fnsSpecInfoClaim.ТипПлат = ФайлДокументОтчетАУСвРазмТребТипПлат.Item0;
+                    fnsSpecInfoClaim.ПрЗалог = crrGeneral;
+                    fnsSpecInfoClaim.ТипПлат = crrPayments;
                     fnsSpecInfoClaim.СуммТК = FormatSum(item.Сумма);
 
                     // Only the last space-separated token is used as the date, e.g. "погашено
