@@ -887,12 +887,12 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Legal
                         property.ДатаПогаш = FnsReportConverterUtil.DateValideAndFormat(date, false);
                     }
 
-                    // The paid amount must be numeric text, because an empty value throws here.
-                    property.СуммПогаш = decimal.Parse(item.Погашено);
+                    // An empty paid amount counts as 0. Other text must be numeric.
+                    property.СуммПогаш = string.IsNullOrEmpty(item.Погашено) ? 0 : decimal.Parse(item.Погашено);
 
                     // The percentage is truncated toward zero, so 0.9 is treated as zero. A zero
                     // percentage leaves the field unset.
-                    int percent = (int)decimal.Parse(item.Процент_погашения);
+                    int percent = string.IsNullOrEmpty(item.Процент_погашения) ? 0 : (int)decimal.Parse(item.Процент_погашения);
                     if (percent > 0)
                     {
                         property.ПроцПогаш = percent.ToString();
