@@ -379,12 +379,13 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
             // extra text around the group name still matches.
             foreach (var root in value)
             {
-                // This flag is set once per group and is never reset inside the loop. After one
-                // pledged object, every later object in the same group is also marked as pledged.
+                // This flag is reset for each object, so only objects with a pledgee are marked as
+                // pledged.
                 ФайлДокументОтчетАУСвИнвИмущПрЗалог залогPR = ФайлДокументОтчетАУСвИнвИмущПрЗалог.Item0;
                 foreach (var rootSub in root.Список_объектов)
                 {
                     var item = new ФайлДокументОтчетАУСвИнвИмущ();
+                    залогPR = ФайлДокументОтчетАУСвИнвИмущПрЗалог.Item0;
                     if (rootSub.Залогодержатель != null && rootSub.Залогодержатель.Length>0)
                     {
                         залогPR = ФайлДокументОтчетАУСвИнвИмущПрЗалог.Item1;// есть залог
@@ -810,8 +811,8 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
                     // Creditor rows before any heading fall into queue Item1 with payment type
                     // Item0.
                     item.ОчерУпл = currentOchered;
-                    item.ПрЗалог = ФайлДокументОтчетАУСвРазмТребПрЗалог.Item1;
-                    item.ТипПлат = ФайлДокументОтчетАУСвРазмТребТипПлат.Item0;
+                    item.ПрЗалог = privilege;
+                    item.ТипПлат = payType;
                     item.СуммТК = FnsReportConverterUtil.FormatSum(node.Сумма);
                     
                     // Only the last space-separated token is taken as the date. A value that fails
