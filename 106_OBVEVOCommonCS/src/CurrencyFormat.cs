@@ -45,7 +45,7 @@ namespace OBVEVO.Common.CS
 				var divider = isThousand ? 1000 : 100;
 				// Truncates toward zero at the displayed precision, e.g. 1.239 gives 1.23 and
 				// -1.239 gives -1.23.
-				sum = Math.Sign(sum) * Math.Floor(Math.Abs(sum) * divider) / divider;
+				sum = Math.Sign(sum) * (double)(Math.Floor((decimal)Math.Abs(sum) * divider) / divider);
 			}
 			return String.Format(curFormat, sum);
 
