@@ -5,8 +5,8 @@ using System.Runtime.Serialization;
 namespace OBVEVO.Common.CS.DataMap
 {
 	/// <summary>
-	/// Serializable, so the base field's state can travel with a table description. The link itself
-	/// is passed in or set later through SetLinkTo.
+	/// Serializable, so the field's state can travel with a table description. The link itself
+	/// is passed in, restored on deserialization, or set later through SetLinkTo.
 	/// </summary>
 	[Serializable]
 	public class FKGuidFieldD : UFieldD, ForeignKey
@@ -40,7 +40,10 @@ namespace OBVEVO.Common.CS.DataMap
 			info.AddValue("link_to", this.link_to);
 		}
 		#region Serialization
-		protected FKGuidFieldD(SerializationInfo info, StreamingContext context): base(info, context) {}
+		protected FKGuidFieldD(SerializationInfo info, StreamingContext context): base(info, context)
+		{
+			this.link_to = (ITableD)info.GetValue("link_to", typeof(ITableD));
+		}
 		#endregion
 	}
 
