@@ -292,7 +292,7 @@ namespace OBVEVO.Common.CS.DataMap
 		}
 
         /// <summary>
-        /// Only the names and the parent are read back here, so a rebuilt table has no fields.
+        /// The names, the parent and the first and last fields are read back here.
         /// </summary>
         protected TableDList(SerializationInfo info, StreamingContext context)
         {
@@ -300,6 +300,8 @@ namespace OBVEVO.Common.CS.DataMap
             _LName = info.GetString("_LName");
             _ObjectName = info.GetString("_ObjectName");
             _parent = (TableDList)info.GetValue("_parent", typeof(TableDList));
+            _first = (UFieldD)info.GetValue("_first", typeof(UFieldD));
+            _last = (UFieldD)info.GetValue("_last", typeof(UFieldD));
         }
     }
 
