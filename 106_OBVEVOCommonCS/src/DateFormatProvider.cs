@@ -26,7 +26,7 @@ namespace OBVEVO.Common.CS
                 return date == DateTime.MinValue ? string.Empty : StringUtil.FormatDate(date);
             }
             else
-                return argToBeFormatted.ToString();
+                return argToBeFormatted == null ? string.Empty : argToBeFormatted.ToString();
         }
 
         public static DateFormatProvider Instance = new DateFormatProvider();
