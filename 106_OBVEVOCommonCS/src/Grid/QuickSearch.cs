@@ -151,7 +151,7 @@ namespace OBVEVO.Common.CS.Grid
 				}
 			}
 			this.CurrentRowAction();
-			this.SearchChangedEvent(this.rows.Count);
+			if (this.SearchChangedEvent != null) this.SearchChangedEvent(this.rows.Count);
 		}
 
 		private void SelectRow(DataRow row, bool select) 
