@@ -357,15 +357,15 @@ namespace OBVEVO.Common.CS.Lists
         }
 
         /// <summary>
-        /// Items from this list are already wrapped and get wrapped a second time before being
-        /// compared by reference.
+        /// Items from this list are already wrapped and are compared with the value as they are,
+        /// by Equals.
         /// </summary>
         public int IndexOf(object v)
         { 
             int i = 0;
             foreach (object p in this)
             {
-                if (_w.Wrap(p) == v)
+                if (object.Equals(p, v))
                     return i;
                 i++;
             }
