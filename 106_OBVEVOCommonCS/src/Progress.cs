@@ -209,9 +209,24 @@ namespace OBVEVO.Common.CS
 
         private static void OnTimedEvent(object pSource, EventArgs pEvent)
         {
-            // System.Timers.Timer raises Elapsed on a thread-pool thread, and this handler sets
-            // the label from there without Invoke.
-            progressForm.lblTimePass.Text = sw.Elapsed.ToString(@"hh\:mm\:ss");
+            // System.Timers.Timer raises Elapsed on a thread-pool thread, so the label is set
+            // through BeginInvoke on the form that is current at the tick.
+            Progress form = progressForm;
+            if (form == null || form.IsDisposed)
+                return;
+            string elapsed = sw.Elapsed.ToString(@"hh\:mm\:ss");
+            try
+            {
+                form.BeginInvoke((MethodInvoker)delegate
+                {
+                    if (!form.IsDisposed)
+                        form.lblTimePass.Text = elapsed;
+                });
+            }
+            catch (InvalidOperationException error)
+            {
+                log.DebugFormat("Elapsed time was not shown: {0}", error);
+            }
         }
 
         public static Progress SetCancellable(bool cancellable = true)
