@@ -397,7 +397,7 @@ namespace OBVEVO.Common.CS
 						  select node;
 			// Only public members are visited, static ones included. Every public string property
 			// met here must have a setter, and the object graph must have no cycles, since each
-			// non-primitive member is recursed into.
+			// member of a reference type is recursed into.
 			foreach (MemberInfo item in members)
 			{
 				Type memberType = item.MemberType == MemberTypes.Property ? ((PropertyInfo)item).PropertyType : ((FieldInfo)item).FieldType;
@@ -410,7 +410,7 @@ namespace OBVEVO.Common.CS
 						SetMemberValue(item, obj, RemoveControlSymbols(pre));
 					}
 				}
-				else if (!memberType.IsPrimitive)
+				else if (!memberType.IsValueType)
 				{
 					// Array elements are cleaned in place; the array reference itself is never
 					// replaced.
