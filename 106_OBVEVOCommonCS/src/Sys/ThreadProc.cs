@@ -43,9 +43,15 @@ namespace OBVEVO.Common.CS.Sys
         public virtual void Cancel(System.Windows.Forms.Form form)
         {
             // Suspend and Resume need the thread to be running. Otherwise they throw.
-            CurrentThread.Suspend();
+            bool running = CurrentThread != null && CurrentThread.IsAlive;
+            if (running)
+                CurrentThread.Suspend();
             this.ThreadCanceled = AlertCS.YesNo(form, "Вы действительно хотите прервать процесс?");
-            CurrentThread.Resume();
+            if (running)
+                CurrentThread.Resume();
+            if (this.ThreadCanceled && this.CancelThread != null
+                && (CancelThread.ThreadState & ThreadState.Unstarted) != 0)
+                CancelThread.Start();
         }
 
         /// <summary>
