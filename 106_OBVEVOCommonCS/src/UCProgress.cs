@@ -192,9 +192,11 @@ namespace OBVEVO.Common.CS
 
         public static UCProgress CreateWithCloseButton()
         {
-            // This sets only visibility; the buttons keep the shifted positions the constructor
-            // gave them.
-            return new UCProgress() { btnClose = { Visible = true } };
+            // ShowCloseButton also moves Pause and Finish back from the shifted positions the
+            // constructor gave them.
+            UCProgress ucProgress = new UCProgress();
+            ucProgress.ShowCloseButton();
+            return ucProgress;
         }
 
         private void FillEstimatedTime(long items_processed, long items_willprocess)
@@ -392,6 +394,11 @@ namespace OBVEVO.Common.CS
             // requests reach it.
             e.m_Pause = pauseWanted;
             e.m_Stop = stopWanted;
+            if (this.InvokeRequired)
+            {
+                this.Invoke(new ProgressHandlerPause(OnProgress), e);
+                return;
+            }
 
             ProgressEventArgs pea = e as ProgressEventArgs;
             if (pea != null && !isClosed)
@@ -611,8 +618,11 @@ namespace OBVEVO.Common.CS
         /// </summary>
         public void ThreadProc()
         {
-            StartEvent();
-            log("Запуск", " {{");
+            this.Invoke((MethodInvoker)delegate
+            {
+                StartEvent();
+                log("Запуск", " {{");
+            });
             this.process.Do();
             LongProcess_Finish();
         }
