@@ -422,7 +422,7 @@ namespace OBVEVO.Common.CS.UI.Controls
 			}
 
 			// close the menu
-			_dropDown.Close();
+			CloseMenu();
 		}
 
 		/// <summary>
