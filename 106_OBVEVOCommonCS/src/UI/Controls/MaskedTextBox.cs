@@ -84,6 +84,12 @@ namespace OBVEVO.Common.CS.UI.Controls
             private set { SetValue(ProviderProperty, value); }
         }
 
+        public MaskedTextBox()
+        {
+            // Each box gets its own provider so text and settings are not shared between instances.
+            this.Provider = new System.ComponentModel.MaskedTextProvider("00/00/0000");
+        }
+
 
         public static readonly DependencyProperty MaskProperty =
             DependencyProperty.Register("Mask", typeof(string), typeof(MaskedTextBox),
