@@ -153,11 +153,11 @@ namespace OBVEVO.Common.CS.UI.Dialogs
 			m_StepSubDescription.Text = step.SubTitle;
 			// Back is enabled only when there is a recorded step to return to, so the first step
 			// shown never offers it.
-			m_ButtonBack.Enabled = prevSteps.Count>0;
+			m_ButtonBack.Enabled = prevSteps.Count>0 && step.CanGoBack;
 			m_ButtonNext.Text = step.NextCommand;
 			step.Panel.Visible = true;
 			step.Panel.Enabled=true;
-			// CanGoBack drives the Cancel button's visibility, not the Back button.
+			// CanGoBack drives the Cancel button's visibility and also gates the Back button.
 			m_ButtonCancel.Visible = step.CanGoBack;
 			step.Focus();
 			// Runs after the new panel is visible, so validation sees the fields of the step now
