@@ -297,7 +297,7 @@ namespace OBVEVO.Common.CS.UI.Grids
 		{
 			// Every row's color is reset before a new search, so highlights from an earlier search
 			// do not stay.
-			ClearAndRestoreBackColor( grid , System.Drawing.SystemColors.Window );
+			ClearAndRestoreBackColor( grid , BackColorNormal );
 
 			// An empty search text only clears the highlights and leaves the current row
 			// unchanged.
@@ -315,7 +315,7 @@ namespace OBVEVO.Common.CS.UI.Grids
 						if ( cell.Value != null &&
 							cell.GetTextToPaint().ToUpper().IndexOf( text.ToUpper() ) != -1 )
 						{
-							row.BackColor = System.Drawing.SystemColors.Highlight;
+							row.BackColor = BackColorHighlight;
 							foundRows.Add( row );
 						}
 					}
