@@ -797,7 +797,7 @@ namespace OBVEVO.Common.CS {
 			if (ctl.Text == String.Empty) return;
 			string snils = ctl.Text;
 			// The 11-digit form and the dashed form "123-456-789 01" are both accepted.
-			Regex rx = new Regex(@"(^\d{11}$)|(\d{3}-\d{3}-\d{3} \d{2})");
+			Regex rx = new Regex(@"(^\d{11}$)|(^\d{3}-\d{3}-\d{3} \d{2}$)");
 			if (!rx.IsMatch(snils)) {
 				this.MarkError(ctl, "Неправильный формат СНИЛС ПФР");
 				return;
