@@ -64,7 +64,7 @@ namespace OBVEVO.Common.CS
      	public const int FILE_ATTRIBUTE_SYSTEM = 0x00000004;     
      	public const int FILE_ATTRIBUTE_DIRECTORY = 0x00000010;     
      	public const int FILE_ATTRIBUTE_ARCHIVE = 0x00000020;     
-     	public const int FILE_ATTRIBUTE_ENCRYPTED = 0x00000040;     
+     	public const int FILE_ATTRIBUTE_ENCRYPTED = 0x00004000;     
      	public const int FILE_ATTRIBUTE_NORMAL = 0x00000080;     
      	public const int FILE_ATTRIBUTE_TEMPORARY = 0x00000100;     
      	public const int FILE_ATTRIBUTE_SPARSE_FILE = 0x00000200;     
