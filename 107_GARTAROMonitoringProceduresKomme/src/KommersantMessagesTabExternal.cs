@@ -119,10 +119,18 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages
                     // inside that UI-thread delegate.
                     _form.BeginInvoke(new MethodInvoker(() =>
                     {
-                        _controller.OpenSubmitionForm(procedure, _form.Owner);
+                        try
+                        {
+                            _controller.OpenSubmitionForm(procedure, _form.Owner);
 
-                        string scriptSuccess = JavascriptCodeHelper.GetJavascriptCode("window.externalObj.success", callId);
-                        _executor.ExecuteVoidScriptAsync(scriptSuccess);
+                            string scriptSuccess = JavascriptCodeHelper.GetJavascriptCode("window.externalObj.success", callId);
+                            _executor.ExecuteVoidScriptAsync(scriptSuccess);
+                        }
+                        catch (Exception)
+                        {
+                            string scriptFail = JavascriptCodeHelper.GetJavascriptCode("window.externalObj.fail", callId);
+                            _executor.ExecuteVoidScriptAsync(scriptFail);
+                        }
                     }));
                 }
                 catch (Exception)
@@ -386,6 +394,11 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages
         {
             if (_form != null)
             {
+                if (_form.InvokeRequired)
+                {
+                    _form.BeginInvoke(new MethodInvoker(EnableForm));
+                    return;
+                }
                 _form.Cursor = Cursors.Default;
                 _form.Enabled = true;
             }
