@@ -66,7 +66,8 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Services
                                      || procedure.ProcedureTypeName.Equals("УД");
             if (isHumanProcedureType) // for human name
             {
-                string[] fio = procedure.DebtorName.Split(' ');
+                string[] fio = procedure.DebtorName.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
+                if (fio.Length < 2) return string.Join("_", fio);
                 // A debtor name with exactly two words gives Surname_I. Three or more words give
                 // Surname_IP from the first letters of the second and third words, and any further
                 // words are ignored.
