@@ -340,7 +340,7 @@ namespace GARTARO.PacketRequest.Data
         internal static DebtorFIO[] Distinct(string lastName, string firstName, string middleName, DebtorFIO[] prevFIOs)
         {
             var newPrevFios = prevFIOs.Distinct()
-                .Where(t => (t.Lastname.Trim() != lastName.Trim()) || (t.Firstname.Trim() != firstName.Trim()) || ( t.Middlename.Trim() != middleName.Trim())).ToArray();
+                .Where(t => (t.Lastname.Trim() != lastName.Trim()) || ((t.Firstname ?? string.Empty).Trim() != firstName.Trim()) || ( (t.Middlename ?? string.Empty).Trim() != middleName.Trim())).ToArray();
             return newPrevFios;
         }
 
