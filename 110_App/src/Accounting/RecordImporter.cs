@@ -167,13 +167,14 @@ namespace Accounting
 		/// <summary>
 		/// Applies a West record against its budget balance. An exact match that is the only record
 		/// for the budget closes it. Otherwise the record is applied partially while the cached
-		/// balance still covers the group total. Anything else is logged and skipped.
+		/// balance still covers the group records not yet processed. Anything else is logged and skipped.
 		/// </summary>
 		private void ApplyToGroup(Transaction2 record, ReferenceNode node, IEnumerable<Transaction2> group, Dictionary<Guid, decimal> balances, Dictionary<Guid, string> names, IDbTransaction transaction)
 		{
 			// total sums every record that shares this BudgetId in the batch, not just this
 			// record. For example, two records of 40 and 60 give a total of 100.
 			decimal total = group.Sum((Transaction2 item) => item.Amount());
+			decimal remaining = group.SkipWhile((Transaction2 item) => !item.Equals(record)).Sum((Transaction2 item) => item.Amount());
 			// The group is already filtered by BudgetId, so count is the group size.
 			int count = group.Count((Transaction2 item) => item.BudgetId() == record.BudgetId());
 			decimal? balance = null;
@@ -198,7 +199,7 @@ namespace Accounting
 			{
 				CloseRecord(record, node, names, transaction);
 			}
-			else if (balance.HasValue && balance >= total)
+			else if (balance.HasValue && balance >= remaining)
 			{
 				ApplyPartial(record, node, names, transaction);
 				// The indexer assumes the key was cached above. That holds whenever balance has a
