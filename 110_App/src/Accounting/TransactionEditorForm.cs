@@ -225,7 +225,7 @@ namespace Accounting
                       .FirstOrDefault(item => item.Id == edited.CategoryId);
         edited.PlannedAmount = entry.Amount;
       }
-      else
+      else if (edited.Kind != Accounting.Region.West || edited.BudgetId == Guid.Empty)
       {
         edited.PlannedAmount = null;
       }
