@@ -20,11 +20,10 @@ namespace Accounts
         {
             string currency = StringTable.nH();
             var premiseData = new ExtractFundPremiseData();
-            // The null check is on one column while the JSON is read from another. If that column
-            // holds null text, DeserializeObject returns null and the next line throws.
+            // JSON holding null text leaves the default premise data in place.
             if (!entry.IsField10Null())
             {
-                premiseData = JsonConvert.DeserializeObject<ExtractFundPremiseData>(entry.PostalCode2);
+                premiseData = JsonConvert.DeserializeObject<ExtractFundPremiseData>(entry.PostalCode2) ?? new ExtractFundPremiseData();
             }
             premiseData.CurrencyUnit = currency;
             if (location != null)
