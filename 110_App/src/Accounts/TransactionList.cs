@@ -41,7 +41,7 @@ namespace Accounts
             result.Transactions = new System.Collections.Generic.List<Transaction2>();
             // Sorting happens before mapping, so the form shows newest first no matter how the
             // input is ordered.
-            foreach (TransactionRow payment in System.Linq.Enumerable.OrderByDescending(System.Linq.Enumerable.Where(payments, (TransactionRow t) => t.aP() || t.m == System.Guid.Empty), (TransactionRow t) => t.I))
+            foreach (TransactionRow payment in System.Linq.Enumerable.OrderByDescending(System.Linq.Enumerable.Where(payments, (TransactionRow t) => t.aP() || t.m == System.Guid.Empty), (TransactionRow t) => t.aG() ? (System.DateTime?)null : t.I))
             {
                 result.Transactions.Add(Transaction2.FromPayment(payment));
             }
