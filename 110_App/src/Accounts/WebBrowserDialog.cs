@@ -1,5 +1,6 @@
 using System;
 using System.ComponentModel;
+using System.Linq;
 using System.Drawing;
 using System.Windows.Forms;
 using GARTARO.Domain.DebtorDebt;
@@ -381,7 +382,11 @@ namespace Accounts
         }
 
         DocumentResult documents = DocumentService.FindDocuments(_explicationFormDataGuid, explicationTabGuid);
-        // This takes the first document found. An empty result would throw here.
+        // This takes the first document found. An empty result opens nothing.
+        if (!documents.Items.Any())
+        {
+          return;
+        }
         _explicationDependency.Open(explicationTabGuid, documents.Items[0].Id, _идРабочейОбласти, this, _procedureGuid);
       }
 
@@ -394,7 +399,11 @@ namespace Accounts
         }
 
         DocumentResult documents = DocumentService.FindDocuments(_explicationFormDataGuid, explicationTabGuid);
-        // Like confirmation, this assumes at least one document exists in the group.
+        // Like confirmation, an empty result opens nothing.
+        if (!documents.Items.Any())
+        {
+          return;
+        }
         _explicationDependency.Open(explicationTabGuid, documents.Items[0].Id, _идРабочейОбласти, this, _procedureGuid);
       }
 
