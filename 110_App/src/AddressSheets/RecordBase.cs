@@ -1114,6 +1114,8 @@ namespace App.Controls
 
             primaryToggle = source.primaryToggle.Clone();
             secondaryToggle = source.secondaryToggle.Clone();
+            // The clones take the places of the two toggles the constructor appended.
+            Toggles = Toggles.Take(Toggles.Length - 2).Concat(new[] { primaryToggle, secondaryToggle }).ToArray();
         }
 
         /// <summary>
