@@ -95,7 +95,7 @@ namespace Addresses
         public AddressDialog(string aa, string ab = "")
         {
             this.InitializeLayout();
-            this.AutoScaleDimensions = new System.Drawing.SizeF(400f, 436f);
+            this.AutoScaleDimensions = new System.Drawing.SizeF(96f, 96f);
             this.AutoScaleMode = AutoScaleMode.Dpi;
             this.serializer = new JavaScriptSerializer();
             this.ShowPage(aa);
