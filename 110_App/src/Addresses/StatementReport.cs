@@ -877,20 +877,20 @@ namespace Addresses
                             // This guard is needed because Hashtable.Add throws on a duplicate
                             // key. A company seen again after another one is neither re-added nor
                             // reset.
-                            if (!companies.Contains(item.M))
+                            if (!companies.Contains(item.M ?? ""))
                             {
-                                companies.Add(item.M);
-                                buyTotals.Add(item.M, 0d);
-                                sellTotals.Add(item.M, 0d);
-                                balanceTotals.Add(item.M, 0d);
+                                companies.Add(item.M ?? "");
+                                buyTotals.Add(item.M ?? "", 0d);
+                                sellTotals.Add(item.M ?? "", 0d);
+                                balanceTotals.Add(item.M ?? "", 0d);
                             }
                         }
 
                         if (!item.Be() && item.o)
                         {
-                            AddToTotal(buyTotals, item.M, item.E);
-                            AddToTotal(sellTotals, item.M, item.e);
-                            AddToTotal(balanceTotals, item.M, item.E - item.e);
+                            AddToTotal(buyTotals, item.M ?? "", item.E);
+                            AddToTotal(sellTotals, item.M ?? "", item.e);
+                            AddToTotal(balanceTotals, item.M ?? "", item.E - item.e);
                             {
                                 totals[0] += item.E;
                                 totals[1] += item.E - item.e;
