@@ -242,7 +242,8 @@ namespace AmaCore
             // Drops everything up to the end of the first occurrence of the stripped text.
             // Example: source "abcXYZdef" with "XYZ" gives IndexOf 3 + 3 = 6 and leaves "def". An
             // empty stripped text removes nothing, because IndexOf of an empty string is 0.
-            string strAfter = sourceStr.Remove(0, (sourceStr.IndexOf(shortName) + shortName.Length));
+            int markerIndex = sourceStr.IndexOf(shortName);
+            string strAfter = markerIndex < 0 ? sourceStr : sourceStr.Remove(0, (markerIndex + shortName.Length));
             Regex regex3 = new Regex(regexPattern_NdsSum);
             string moneyStr = GetStringFromMatch(regex3.Match(strAfter));
             Regex regex02 = new Regex(StringTable.Oh());
