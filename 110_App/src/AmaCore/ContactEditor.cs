@@ -367,27 +367,10 @@ namespace AmaCore
 
         public string GetFax()
         {
-            return Phone().Text.Trim();
-        }
-
-        public void SetFax(string value)
-        {
-            if (value.Length > 255)
-            {
-                Phone().Text = value.Substring(0, 255);
-            }
-            else
-            {
-                Phone().Text = value;
-            }
-        }
-
-        public string GetCell()
-        {
             return Fax().Text.Trim();
         }
 
-        public void SetCell(string value)
+        public void SetFax(string value)
         {
             if (value.Length > 25)
             {
@@ -399,12 +382,12 @@ namespace AmaCore
             }
         }
 
-        public string GetPhone()
+        public string GetCell()
         {
             return Cell().Text.Trim();
         }
 
-        public void SetPhone(string value)
+        public void SetCell(string value)
         {
             if (value.Length > 25)
             {
@@ -413,6 +396,23 @@ namespace AmaCore
             else
             {
                 Cell().Text = value;
+            }
+        }
+
+        public string GetPhone()
+        {
+            return Phone().Text.Trim();
+        }
+
+        public void SetPhone(string value)
+        {
+            if (value.Length > 100)
+            {
+                Phone().Text = value.Substring(0, 100);
+            }
+            else
+            {
+                Phone().Text = value;
             }
         }
 
