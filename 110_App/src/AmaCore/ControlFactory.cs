@@ -697,7 +697,7 @@ namespace AmaCore
             // The buffer is one 4-byte int; size is passed in and receives the length written.
             int size = 4;
             int value = 0;
-            if (!NativeMethods.GetTokenInformation(token, 24, ref value, size, ref size))
+            if (!NativeMethods.GetTokenInformation(token, 20, ref value, size, ref size))
             {
                 // A failed query throws with the last Win32 error appended to the message.
                 throw new Exception(StringTable.TokenInformationError() + Marshal.GetLastWin32Error().ToString());
@@ -712,13 +712,12 @@ namespace AmaCore
         public static bool IsProcessElevated()
         {
             IntPtr token = IntPtr.Zero;
-            int value = 1;
             bool result;
-            // Returns the result of SetTokenInformation on the process token, not a read of the
-            // elevation state; an open failure gives false.
+            // Returns the elevation state read from the process token; an open failure gives
+            // false.
             if (NativeMethods.OpenProcessToken(NativeMethods.GetCurrentProcess(), 33554432, ref token))
             {
-                result = NativeMethods.SetTokenInformation(token, 24u, ref value, Marshal.SizeOf<int>(value));
+                result = ShellHelper.IsTokenElevated(token);
             }
             else
             {
@@ -1064,8 +1063,8 @@ namespace AmaCore
                 // An entry of unknown size, reported as -1, is rejected with an exception.
                 if (entry.Size != -1L)
                 {
-                    // Reads one byte fewer than the entry's recorded size.
-                    return reader.ReadBytes(checked((int)(entry.Size - 1L)));
+                    // Reads the entry's recorded size.
+                    return reader.ReadBytes(checked((int)entry.Size));
                 }
                 throw new ArgumentException(StringTable.UnknownEntrySizeMessage());
             }
