@@ -171,7 +171,7 @@ namespace AmaCore
 			{
 				// Going through Text reparses the formatted date, which also refreshes the
 				// display.
-				this.Text = this.Popup.SelectedDate.ToString(this.DateFormat);
+				this.Text = this.Popup.SelectedDate.ToString(this.DateFormat, this.culture);
 			}
 			this.Popup = null;
 		}
