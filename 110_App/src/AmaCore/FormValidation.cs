@@ -684,10 +684,13 @@ namespace AmaCore
 			{
 				if (IsMaskedDateValid(maskedTextBox))
 				{
-					// Only the strict format is parsed here. A date in the second format passes
-					// IsMaskedDateValid, then fails this parse and is cleared without the maxDate
-					// check.
-					if (DateTime.TryParseExact(maskedTextBox.Text, StringTable.CachedString947(), CultureInfo.InvariantCulture, DateTimeStyles.None, out var result) && DateTime.Compare(result, maxDate) > 0)
+					// Both accepted formats are parsed here, the same ones IsMaskedDateValid
+					// allows, so a date in either format is checked against maxDate.
+					if (DateTime.TryParseExact(maskedTextBox.Text, new string[2]
+					{
+						StringTable.CachedString947(),
+						StringTable.CachedString948()
+					}, CultureInfo.InvariantCulture, DateTimeStyles.None, out var result) && DateTime.Compare(result, maxDate) > 0)
 					{
 						if (message == null)
 						{
