@@ -47,10 +47,13 @@ namespace AmaCore
             if (resized == null)
                 return;
 
+            string tempName = fileName + ".tmp";
+            using (FileStream stream = new FileStream(tempName, FileMode.Create))
+            {
+                resized.Save(stream, format);
+            }
             File.Delete(fileName);
-            FileStream stream = new FileStream(fileName, FileMode.Create);
-            resized.Save(stream, format);
-            stream.Close();
+            File.Move(tempName, fileName);
         }
 
         /// <summary>
