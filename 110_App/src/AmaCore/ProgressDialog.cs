@@ -182,6 +182,7 @@ namespace AmaCore
                 case Priority.Level2:
                     {
                         _worker = null;
+                        GetCancelButton().Enabled = true;
                         Close();
                         return;
                     }
