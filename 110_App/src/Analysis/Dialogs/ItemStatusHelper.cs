@@ -780,7 +780,7 @@ namespace Analysis.Dialogs
                 var list = new List<AssemblyParticipant>();
                 // Registered committee members come first, then registered committee creditors
                 // without vote. No claims or shares are set for either.
-                foreach (CommCreditorMember commMember in commMembers)
+                foreach (CommCreditorMember commMember in commMembers ?? new CommCreditorMember[0])
                 {
                     if (commMember.IsRegistred)
                     {
@@ -788,7 +788,7 @@ namespace Analysis.Dialogs
                     }
                 }
 
-                foreach (CreditorMember member in withoutVote)
+                foreach (CreditorMember member in withoutVote ?? new CreditorMember[0])
                 {
                     if (member.IsRegistred)
                     {
@@ -1058,7 +1058,7 @@ namespace Analysis.Dialogs
             {
                 try
                 {
-                    if (creditor.CanVote)
+                    if (creditor.CanVote && creditor.ClaimSum != null)
                     {
                         if (creditor.ClaimSum.NotDeposit.HasValue)
                         {
@@ -1087,7 +1087,7 @@ namespace Analysis.Dialogs
 
                         // Suggestion amounts are added only for registered creditors that have an
                         // Id and no joint claim.
-                        if (creditor.IsRegistred && count != 0 && creditor.JointClaimId == null)
+                        if (creditor.IsRegistred && (creditor.ClaimSum.NotDeposit ?? 0) + (creditor.ClaimSum.Deposit ?? 0) != 0 && creditor.JointClaimId == null)
                         {
                             if (creditor.Id.HasValue)
                             {
