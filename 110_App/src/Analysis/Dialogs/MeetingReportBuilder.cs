@@ -1263,8 +1263,8 @@ namespace Analysis.Dialogs
                             result.Append(StringTable.Elo());
                         }
                         // The vote count must parse as an invariant-culture number. A denominator
-                        // of 0 makes the decimal division throw DivideByZeroException.
-                        result.Append(string.Format(StringTable.ElS(), CommonHelpers.DecimalToText(decimal.Parse(answerItem.КоличествоГолосов, CultureInfo.InvariantCulture) / znamenatel * 100), numberSum));
+                        // of 0 gives a percent of 0.
+                        result.Append(string.Format(StringTable.ElS(), CommonHelpers.DecimalToText(znamenatel == 0 ? 0m : decimal.Parse(answerItem.КоличествоГолосов, CultureInfo.InvariantCulture) / znamenatel * 100), numberSum));
                     }
                     if (answerItem.ЗначениеОтвета == StringTable.Eld())
                     {
@@ -1281,7 +1281,7 @@ namespace Analysis.Dialogs
                         {
                             result.Append(StringTable.Elo());
                         }
-                        result.Append(string.Format(StringTable.ElS(), CommonHelpers.DecimalToText(decimal.Parse(answerItem.КоличествоГолосов, CultureInfo.InvariantCulture) / znamenatel * 100), numberSum));
+                        result.Append(string.Format(StringTable.ElS(), CommonHelpers.DecimalToText(znamenatel == 0 ? 0m : decimal.Parse(answerItem.КоличествоГолосов, CultureInfo.InvariantCulture) / znamenatel * 100), numberSum));
                     }
                     if (answerItem.ЗначениеОтвета == StringTable.Elf())
                     {
@@ -1298,7 +1298,7 @@ namespace Analysis.Dialogs
                         {
                             result.Append(StringTable.Elo());
                         }
-                        result.Append(string.Format(StringTable.Elt(), CommonHelpers.DecimalToText(decimal.Parse(answerItem.КоличествоГолосов, CultureInfo.InvariantCulture) / znamenatel * 100), numberSum));
+                        result.Append(string.Format(StringTable.Elt(), CommonHelpers.DecimalToText(znamenatel == 0 ? 0m : decimal.Parse(answerItem.КоличествоГолосов, CultureInfo.InvariantCulture) / znamenatel * 100), numberSum));
                     }
                 }
             }
@@ -1350,7 +1350,7 @@ namespace Analysis.Dialogs
                     }
                     // Each row's percent is its vote count divided by the denominator, times 100.
                     // Example: 3 of 12 gives 25.
-                    result.Append(string.Format(StringTable.Ely(), CommonHelpers.DecimalToText(decimal.Parse(answerItem.КоличествоГолосов, CultureInfo.InvariantCulture) / znamenatel * 100), numberSum));
+                    result.Append(string.Format(StringTable.Ely(), CommonHelpers.DecimalToText(znamenatel == 0 ? 0m : decimal.Parse(answerItem.КоличествоГолосов, CultureInfo.InvariantCulture) / znamenatel * 100), numberSum));
                     result.Append(StringTable.BoY());
                     n++;
                 }
@@ -2143,9 +2143,8 @@ namespace Analysis.Dialogs
                 text = value;
             }
             result.AppendFormat(StringTable.bEz(), tag);
-            // The value goes through AppendFormat as a format string, so braces inside it are read
-            // as format items. An unmatched brace throws FormatException.
-            result.AppendFormat(text);
+            // The value is appended as is, so braces inside it are kept literally.
+            result.Append(text);
             result.AppendFormat(StringTable.Emo(), tag);
         }
 
