@@ -82,7 +82,7 @@ namespace Api
 
             this.AddProcessMessage(StringTable.bp());
 
-            // The running flag is set as soon as DoWork begins, even before the listener starts.
+            // The running flag is set as soon as the worker is started, even before the listener starts.
             // Waiting for it keeps the browser from being opened before the background work has
             // started.
             this._oAuth.StartListening();
@@ -357,6 +357,7 @@ namespace Api
             this._worker.DoWork += new DoWorkEventHandler(this.Worker_DoWork);
             this._worker.RunWorkerCompleted += new RunWorkerCompletedEventHandler(this.Worker_RunWorkerCompleted);
             this._worker.ProgressChanged += new ProgressChangedEventHandler(this.Worker_ProgressChanged);
+            this.SetRunning(true);
             this._worker.RunWorkerAsync(this._redirectUri);
         }
 
@@ -606,7 +607,14 @@ namespace Api
 				catch (Exception ex)
 				{
 					// средствами http-сервера отметить ошибку на стороне клиента и в журнале процесса
-					this.WriteResponse(context, ex.Message);
+					try
+					{
+						this.WriteResponse(context, ex.Message);
+					}
+					catch (Exception writeEx)
+					{
+						log.Error(StringTable.CC(), writeEx);
+					}
 					this.AddProcessMessage(this._worker, ex.Message); //для отметки на форме
 				}
 				finally
