@@ -125,8 +125,8 @@ namespace Api
 
         public static void OpenFolder(string folderName, int folderKind)
         {
-            // Passes the folder path, in quotes, to notepad.exe.
-            System.Diagnostics.Process.Start("notepad.exe", string.Format("\"{0}\"", GetDocumentFolder(folderKind, folderName)));
+            // Passes the folder path, in quotes, to explorer.exe.
+            System.Diagnostics.Process.Start("explorer.exe", string.Format("\"{0}\"", GetDocumentFolder(folderKind, folderName)));
         }
 
         /// <summary>
