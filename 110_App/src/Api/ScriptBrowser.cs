@@ -68,9 +68,8 @@ namespace Api
     };
 
     /// <summary>
-    /// Navigation failures are logged, pending messages are pumped, and the call then retries
-    /// itself. There is no retry limit, so a Navigate that keeps throwing recurses until the stack
-    /// is exhausted.
+    /// Navigation failures are logged, pending messages are pumped, and the navigation is then
+    /// tried once more. A second failure is logged and not retried.
     /// </summary>
     public void NavigateWithRetry(string url)
     {
@@ -82,7 +81,14 @@ namespace Api
       {
         log.Error(ex.ToString());
         System.Windows.Forms.Application.DoEvents();
-        NavigateWithRetry(url);
+        try
+        {
+          Navigate(url);
+        }
+        catch (Exception retryEx)
+        {
+          log.Error(retryEx.ToString());
+        }
       }
     }
 
