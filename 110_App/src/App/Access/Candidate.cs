@@ -23,32 +23,32 @@ namespace App.Access
 
         public string ItemText()
         {
-            return this.host.GetTooltip();
+            return this.host.GetTooltip;
         }
 
         public string ItemName()
         {
-            return this.host.GetCaption();
+            return this.host.GetCaption;
         }
 
         public string KeyValue()
         {
-            return this.host.ReadValue(this.owner.Key());
+            return this.host.ReadValue(this.owner.Key);
         }
 
         public string LeftValue()
         {
-            return this.host.ReadValue(this.owner.Left());
+            return this.host.ReadValue(this.owner.Left);
         }
 
         public string RightValue()
         {
-            return this.host.ReadValue(this.owner.Right());
+            return this.host.ReadValue(this.owner.Right);
         }
 
         public void SetRightValue(string value)
         {
-            this.host.WriteValue(this.owner.Right(), value);
+            this.host.WriteValue(this.owner.Right, value);
         }
 
         /// <summary>
@@ -103,7 +103,7 @@ namespace App.Access
 
         public bool HasConflict()
         {
-            return this.host.IsRequired();
+            return this.host.IsRequired;
         }
     }
 }
