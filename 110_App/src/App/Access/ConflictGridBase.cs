@@ -423,7 +423,9 @@ namespace App.Access {
         }
 
         protected virtual void OnMergeLinkClicked(object sender, LinkLabelLinkClickedEventArgs e) {
-            // Acts on the row of the current cell, so a current cell must exist.
+            // Acts on the row of the current cell, so nothing is done without a current cell.
+            if (this.Grid.CurrentCell == null)
+                return;
             Xceed.Grid.DataRow row = (Xceed.Grid.DataRow)this.Grid.CurrentCell.ParentRow;
             Candidate candidate = (Candidate)this.Document.GetItems()[row.Index];
             this.ShowDetails(candidate);
