@@ -17,8 +17,8 @@ namespace App.Adapters {
 	public class FlaggedColumnFilter : ColumnBase
 	{
 		/// <summary>
-		/// Defaults to true. The deserialization constructor below does not restore it, so a
-		/// deserialized filter starts with true.
+		/// Defaults to true. The deserialization constructor below restores it when the stored
+		/// data holds it; otherwise a deserialized filter starts with true.
 		/// </summary>
 		private bool includeEmpty = true;
 
@@ -141,6 +141,20 @@ namespace App.Adapters {
 		protected FlaggedColumnFilter (System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
 			: base (info, context)
 		{
+			foreach (System.Runtime.Serialization.SerializationEntry entry in info)
+			{
+				if (entry.Name == "FlaggedColumnFilter.includeEmpty")
+					includeEmpty = (bool) entry.Value;
+			}
+		}
+
+		/// <summary>
+		/// Сохраняет данные для сериализации.
+		/// </summary>
+		public override void GetObjectData (System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
+		{
+			base.GetObjectData (info, context);
+			info.AddValue ("FlaggedColumnFilter.includeEmpty", includeEmpty);
 		}
 
 	}
