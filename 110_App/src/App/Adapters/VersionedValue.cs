@@ -39,28 +39,33 @@ namespace App.Adapters
 
         /// <summary>
         /// When the versions differ, copies this value and version into other and returns true.
-        /// Returns false when they are equal. Locks this, then other, and other must be a
+        /// Returns false when they are equal. Locks this, releases it, then locks other, and other must be a
         /// VersionedValue or the cast throws.
         /// </summary>
         public bool Precedes(IRankedEntity other)
         {
             VersionedValue target = (VersionedValue)other;
+            int sourceVersion;
+            object sourceValue;
 
             lock (this)
             {
-                if (version == target.GetRank())
+                sourceVersion = version;
+                sourceValue = currentValue;
+            }
+
+            lock (target)
+            {
+                if (sourceVersion == target.version)
                 {
                     return false;
                 }
 
-                lock (target)
-                {
-                    target.version = version;
-                    target.currentValue = currentValue;
-                }
-
-                return true;
+                target.version = sourceVersion;
+                target.currentValue = sourceValue;
             }
+
+            return true;
         }
     }
 }
