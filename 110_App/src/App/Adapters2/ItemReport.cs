@@ -95,11 +95,12 @@ namespace App.Adapters2
                     double a_norm_val = (double)((ITextSettings)this.a_analit_iter.Label(StringTable.dNQ())).Stamp(this.a_creation_date);
                     ((RecordBase)section).Amount(this.reader.o());
                     ((RecordBase)section).Amount(section.Amount() * a_work_metr);
-                    // Division of doubles does not throw, so a zero second value yields infinity
-                    // or NaN rather than reaching the catch.
+                    // Division of doubles does not throw, so a zero second value is skipped
+                    // and the amount is left undivided.
                     try
                     {
-                        ((RecordBase)section).Amount(section.Amount() / a_norm_val);
+                        if (a_norm_val != 0)
+                            ((RecordBase)section).Amount(section.Amount() / a_norm_val);
                     }
                     catch
                     {
