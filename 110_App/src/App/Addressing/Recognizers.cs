@@ -60,7 +60,7 @@ namespace App.Addressing
                 return;
             }
             // Each recognizer searches the whole original value independently; order matters only
-            // because the check below reads what they left on the first item.
+            // because the check below reads what they left on each item.
             new IndexRecognizer().Append(value, record);
             new RegionRecognizer().Append(value, record);
             new SettlementRecognizer().Append(value, record);
@@ -69,17 +69,18 @@ namespace App.Addressing
             IList items = OptionsForm.BuildOptionList((IDetailOwner)record);
             if (items.Count > 0)
             {
-                // Only the first selected item is checked and reset; other items keep whatever the
-                // recognizers wrote.
-                IDetailItem first = items[0] as IDetailItem;
+                // Every selected item is checked and reset on its own.
                 // If region, locality or in-locality address is missing, the partial parse is
                 // discarded and the whole input goes into Title, so the address is never stored
                 // half-split.
-                if (string.IsNullOrEmpty(((IContentLink)first).Content) || string.IsNullOrEmpty(((INameFields)first).Category) || string.IsNullOrEmpty(((INameFields)first).Title))
+                foreach (IDetailItem item in items)
                 {
-                    ((IContentLink)first).Content = string.Empty;
-                    ((INameFields)first).Category = string.Empty;
-                    ((INameFields)first).Title = value;
+                    if (string.IsNullOrEmpty(((IContentLink)item).Content) || string.IsNullOrEmpty(((INameFields)item).Category) || string.IsNullOrEmpty(((INameFields)item).Title))
+                    {
+                        ((IContentLink)item).Content = string.Empty;
+                        ((INameFields)item).Category = string.Empty;
+                        ((INameFields)item).Title = value;
+                    }
                 }
             }
         }
