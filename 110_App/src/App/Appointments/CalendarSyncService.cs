@@ -626,8 +626,9 @@ namespace App.Appointments
                                 catch (ApiException2 e)
                                 {
                                     _log.Error(StringTable.BIt(), e);
-                                    // On an API error the appointment is neither saved nor removed
-                                    // from the dictionary, so the cleanup loop unlinks it.
+                                    // On an API error the appointment is not saved, and it is
+                                    // removed from the dictionary so the cleanup loop keeps its link.
+                                    allAppointments.Remove(currentEvent.iCalUID);
                                     continue;
                                 }
                                 eventList[i] = currentEvent;
@@ -647,6 +648,7 @@ namespace App.Appointments
                                     catch (ApiException2 e)
                                     {
                                         _log.Error(StringTable.BIt(), e);
+                                        allAppointments.Remove(currentEvent.iCalUID);
                                         continue;
                                     }
                                     eventList[i] = currentEvent;
@@ -1042,9 +1044,11 @@ namespace App.Appointments
                     {
                         DebtorTable.DebtorRow debtor = _debtorManager.A.FirstOrDefault(d => d.A == procedure.B);
                         appointment.ManProcID = manProcId.Value;
-                        // No check is made on debtor here; if no debtor row matches procedure.B,
-                        // reading debtor.A throws.
-                        appointment.DebtorID = debtor.A;
+                        // The debtor is set only when a debtor row matches procedure.B.
+                        if (debtor != null)
+                        {
+                            appointment.DebtorID = debtor.A;
+                        }
                     }
                 }
             }
@@ -1182,8 +1186,8 @@ namespace App.Appointments
             bool isEfrsbEvent = efrsbPublicationDocRepType.Contains((AppointmentType)appointment.Type) && eventKindArray.Contains(eventKind);
             if (isEfrsbEvent)
             {
-                // Unlike the insert path, this description is not turned into HTML.
-                googleEvent.description = AppointmentText.BuildDescription(appointment, debtor);
+                // As on the insert path, this description is turned into HTML.
+                googleEvent.description = GetHtmlDescription(AppointmentText.BuildDescription(appointment, debtor));
             }
             else
             {
@@ -1390,8 +1394,7 @@ namespace App.Appointments
                     if (appointmentManProcedure != null)
                     {
                         debtor = _debtorManager.A.FirstOrDefault(d => d.A == appointmentManProcedure.B);
-                        // arbitr can be null, and then arbitr.b below throws; the caller's catch
-                        // reports it as a failed appointment.
+                        // arbitr can be null, and then an empty value is used below.
                         arbitr = _arbitrManager.A.FirstOrDefault(a => a.A == appointmentManProcedure.a);
                     }
                 }
@@ -1409,7 +1412,7 @@ namespace App.Appointments
                     {
                         debtorName = debtor.B;
                     }
-                    string procedureName = string.Format(StringTable.BIV(), debtorName, arbitr.b, procedureManName)
+                    string procedureName = string.Format(StringTable.BIV(), debtorName, arbitr != null ? (object)arbitr.b : string.Empty, procedureManName)
                                                                     .Trim(new char[] { ' ', ',' });
                     extendedProperties.ProcedureName = procedureName;
                 }
