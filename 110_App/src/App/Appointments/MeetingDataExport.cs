@@ -1084,7 +1084,7 @@ namespace App.Appointments
                         notAllVote = true;
                         deposit = 0m;
                     }
-                    else
+                    else if (!claim.IsForeign)
                     {
                         deposit = claim.Balance3;
                     }
