@@ -265,7 +265,7 @@ namespace App.Appointments
         public TextCell(string pValue, System.Drawing.Font pFont, int pWidth, int pLeftOffset, 
             System.Drawing.ContentAlignment pDirection, bool pSplitWords, bool pNeedTotalOut)
         {
-            // This overload stores pSplitWords in IsBold and pNeedTotalOut in IsHidden; IsItalic
+            // This overload stores pSplitWords in IsBold and pNeedTotalOut in IsItalic; IsHidden
             // is forced to false, and Kind, Rotation and IsUnderlined keep their defaults.
             Text = pValue;
             CellFont = pFont;
@@ -273,8 +273,8 @@ namespace App.Appointments
             Height = pLeftOffset;
             Alignment = pDirection;
             IsBold = pSplitWords;
-            IsItalic = false;
-            IsHidden = pNeedTotalOut;
+            IsItalic = pNeedTotalOut;
+            IsHidden = false;
             Spacing = 0;
             Scale = 0F;
         }
@@ -301,11 +301,11 @@ namespace App.Appointments
             Width = pWidth;
             Height = pLeftOffset;
             Alignment = pDirection;
-            // Unlike the first overload, pSplitWords goes to IsItalic here and IsBold stays false;
-            // pParamsMaxCountCol lands in Spacing and pFormatHeight in Scale.
-            IsItalic = pSplitWords;
-            IsHidden = pNeedTotalOut;
-            Spacing = pParamsMaxCountCol;
+            // As in the first overload, pSplitWords goes to IsBold and pNeedTotalOut to IsItalic;
+            // pParamsMaxCountCol lands in Rotation and pFormatHeight in Scale.
+            IsBold = pSplitWords;
+            IsItalic = pNeedTotalOut;
+            Rotation = pParamsMaxCountCol;
             Scale = pFormatHeight;
             // Kind defaults to CellKind.нет when the caller omits pRoutineType.
             Kind = pRoutineType;
@@ -335,7 +335,7 @@ namespace App.Appointments
             Width = pWidth;
             Height = pLeftOffset;
             Alignment = pDirection;
-            IsItalic = pSplitWords;
+            IsBold = pSplitWords;
             Rotation = pNeedTotalOut;
             Spacing = pParamsMaxCountCol;
             Scale = pFormatHeight;
