@@ -144,9 +144,9 @@ namespace App.Appointments
                         }
                         else if (reader.NodeType == System.Xml.XmlNodeType.Text)
                         {
-                            // Assigning InnerText replaces any earlier value, so for mixed content
-                            // only the last text run survives.
-                            openNodes.Peek().InnerText = reader.Value;
+                            // Each text run is appended as a text node, so child elements already
+                            // attached to the element are kept.
+                            openNodes.Peek().AppendChild(document.CreateTextNode(reader.Value));
                         }
                     }
 
