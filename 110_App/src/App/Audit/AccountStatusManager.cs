@@ -55,7 +55,7 @@ namespace App.Audit
                 return false;
             }
 
-            AccountSet.AccountEntry selectedRow = _mainForm.CurrentMode().A.FirstOrDefault(isMasterAccount);
+            AccountSet.AccountEntry selectedRow = _mainForm.CurrentMode().A.FirstOrDefault(row => (row.RowState != DataRowState.Deleted) && isMasterAccount(row));
 
             if (selectedRow == null)
             {
@@ -192,7 +192,7 @@ namespace App.Audit
                 {
                     // Counts other accounts with the same type as the selected one, excluding the
                     // selected account by key.
-                    if (_mainForm.CurrentMode().A.Where(row => (row.A != selectedRow.A) && (row.I == selectedRow.I)).ToList().Count == 0)
+                    if (_mainForm.CurrentMode().A.Where(row => (row.RowState != DataRowState.Deleted) && (row.A != selectedRow.A) && (!row.aC()) && (row.I == selectedRow.I)).ToList().Count == 0)
                     {
                         MessageDisplay.ShowInformation(_mainForm.ActiveForm(), string.Format(a_noMasterAccountMessage,
                             selectedRow.I == 2 ?
