@@ -207,8 +207,8 @@ namespace App.Audit
         {
             // Values that are null or not numbers parse to 0, so they sort together with real
             // zeros.
-            int.TryParse(Property.GetValue(x, null)?.ToString(), out int first);
-            int.TryParse(Property.GetValue(y, null)?.ToString(), out int second);
+            long.TryParse(Property.GetValue(x, null)?.ToString(), out long first);
+            long.TryParse(Property.GetValue(y, null)?.ToString(), out long second);
 
             return first.CompareTo(second);
         }
