@@ -92,7 +92,7 @@ namespace App.Audit
             if (System.Enum.TryParse(row.CategoryCode.ToString(), out category) && category != default(RecordHelper.PropertyCategory))
                 LogTextExtensions.AppendWithSeparator(text, StringTable.PropertyCategoryFormat(), EnumTitles.GetTitle(category));
 
-            if (!row.IsRemarkNull() && !string.IsNullOrEmpty(row.Details))
+            if (!row.IsDetailsNull() && !string.IsNullOrEmpty(row.Details))
                 LogTextExtensions.AppendWithSeparator(text, StringTable.DetailsFormat(), row.Details);
 
             // Quantity, book value and the money fields below are written whenever they are
@@ -502,7 +502,7 @@ namespace App.Audit
                     if (oldCreditor != null)
                         oldPledgee = string.Format(StringTable.PledgeeFormat(), oldCreditor.IsCategoryNull() ? string.Empty : oldCreditor.Amount.ToString(), oldCreditor.CreditorCode);
 
-                    CreditorRegistryDataSet.CreditorRegistryRow newCreditor = AmountQueries.LoadFirst(row.PledgeeId, null);
+                    CreditorRegistryDataSet.CreditorRegistryRow newCreditor = AmountQueries.LoadFirst(newPledgeeId, null);
                     if (newCreditor != null)
                         newPledgee = string.Format(StringTable.PledgeeFormat(), newCreditor.IsCategoryNull() ? string.Empty : newCreditor.Amount.ToString(), newCreditor.CreditorCode);
 
@@ -1228,11 +1228,11 @@ namespace App.Audit
 
                 // The old id may be the empty Guid. The lookup result for it decides whether the
                 // old side stays empty.
-                BankContactCollection.ContactRow oldContactRow = AddressRepository.LoadByKey(oldContactId, null, null).Contacts[0];
+                BankContactCollection.ContactRow oldContactRow = AddressRepository.LoadByKey(oldContactId, null, null).Contacts.FirstOrDefault();
                 if (oldContactRow != null)
                     oldContact = string.Format(StringTable.ContactText(), oldContactRow.IsAddressNull() ? string.Empty : oldContactRow.Address);
 
-                BankContactCollection.ContactRow newContactRow = AddressRepository.LoadByKey(newContactId, null, null).Contacts[0];
+                BankContactCollection.ContactRow newContactRow = AddressRepository.LoadByKey(newContactId, null, null).Contacts.FirstOrDefault();
                 if (newContactRow != null)
                     newContact = string.Format(StringTable.ContactText(), newContactRow.IsAddressNull() ? string.Empty : newContactRow.Address);
 
