@@ -182,12 +182,15 @@ namespace App.Audit
             }
             else
             {
-                // The bulk delete runs only if some item is marked as stored; all selections are
-                // then cleared, but InDatabase flags are left unchanged.
+                // The bulk delete runs only if some item is marked as stored; all selections and
+                // InDatabase flags are then cleared.
                 if (source.Any(x => x.InDatabase))
                     Accounting.RecordRepository2.DeleteByKey(debtorId, transaction);
                 foreach (CollateralItem item in source)
+                {
                     item.IsSelected = false;
+                    item.InDatabase = false;
+                }
             }
         }
 
