@@ -267,9 +267,13 @@ namespace App.Audit
 
             // Only the update handler is unhooked here, even after a calculate run. The worker
             // object is dropped right after, so any handler left attached goes with it.
-            _backgroundWorker1.DoWork -= this.OnClaimUpdateDoWork;
-            _backgroundWorker1.RunWorkerCompleted -= this.OnWorkerCompleted;
-            _backgroundWorker1 = null;
+            var worker = (BackgroundWorker)sender;
+            worker.DoWork -= this.OnClaimUpdateDoWork;
+            worker.RunWorkerCompleted -= this.OnWorkerCompleted;
+            if (ReferenceEquals(_backgroundWorker1, worker))
+            {
+                _backgroundWorker1 = null;
+            }
         }
 
         /// <summary>
