@@ -304,7 +304,7 @@ namespace App.Audit
                         // name contains the debtor's name, a counter operation is added. Both
                         // become type 3, and the original is moved to the unsettled account for
                         // the full claim amount.
-                        if (ownerOperation.AccountId.Equals(unsettledAccount.AccountId) && mentionsDebtor)
+                        if (unsettledAccount != null && ownerOperation.AccountId.Equals(unsettledAccount.AccountId) && mentionsDebtor)
                         {
                             operation.e = Guid.NewGuid();
                             AccountDataSet.TransactionRow counterOperation = operations.Transactions.T();
