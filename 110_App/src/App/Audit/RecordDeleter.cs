@@ -63,8 +63,12 @@ namespace App.Audit
             string messageSelected = StringTable.DeletedPersonMessage();
 
             AccountSet.AccountEntry selectedPerson = null;
-            // Can be null if the id is not in the main table; the calls below then dereference it.
+            // Can be null if the id is not in the main table; nothing is deleted then.
             selectedPerson = mainModel.CurrentMode().MainTable.FirstOrDefault(r => r.KeyId == personId);
+            if (selectedPerson == null)
+            {
+                return false;
+            }
 
             // Checked before references so the last row of a group with data is refused first.
             if (!CheckOtherRecordsOfSameKind(messageSelected, selectedPerson))
