@@ -84,10 +84,12 @@ namespace App.Audit
         {     
             if (!this.IsDisposed)
             {
-                // Scripts are sent only when marshalling is needed; a call already on the UI
-                // thread does nothing.
+                // Scripts are marshalled when needed; a call already on the UI thread runs
+                // directly.
                 if (this.InvokeRequired)
                     this.Invoke(new Action<string, object[]>(RunScript), new object[] { function, args });
+                else
+                    RunScript(function, args);
             }
         }
 
@@ -98,9 +100,9 @@ namespace App.Audit
 
         private void ExecuteScript(string function, params object[] args)
         {
-            // The arguments are joined as plain text between quote-like markers with no escaping,
-            // so a message holding that character breaks the script.
-            string arguments = StringTable.Kn() + string.Join(StringTable.bge(), args.Select(s => s.ToString())) + StringTable.Kn();
+            // The arguments are joined as text between quote-like markers, with backslashes and
+            // quotes escaped.
+            string arguments = StringTable.Kn() + string.Join(StringTable.bge(), args.Select(s => EscapeScriptArgument(s.ToString()))) + StringTable.Kn();
 
             string script = string.Format(StringTable.bgF(), function, arguments);
             // Before the control handle exists, the script is silently dropped.
@@ -108,10 +110,14 @@ namespace App.Audit
                 UCWebView20.InvokeScript(script);
         }
 
+        private static string EscapeScriptArgument(string value)
+        {
+            return value.Replace("\\", "\\\\").Replace("'", "\\'").Replace("\"", "\\\"");
+        }
+
         private void OnFormClosing(object sender, FormClosingEventArgs e)
         {
-            // Closing is refused and a warning shown until the callback has finished, including
-            // when the callback threw.
+            // Closing is refused and a warning shown until the callback has finished.
             if(callbackCompleted == false)
             {
                 this.Invoke(new Action(ShowCloseWarning));
@@ -176,10 +182,15 @@ namespace App.Audit
 
         private void RunCallback()
         {
-            CloseCallback?.Invoke();
-
-            // Not reached if the callback throws, and then the form cannot be closed.
-            callbackCompleted = true;
+            try
+            {
+                CloseCallback?.Invoke();
+            }
+            finally
+            {
+                // Set even if the callback throws, so the form can still be closed.
+                callbackCompleted = true;
+            }
         }
 
         private void ShowCloseWarning()
