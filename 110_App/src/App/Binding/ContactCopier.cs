@@ -9,10 +9,10 @@ namespace App.Binding
         public static void CopyContact(IPersonRecord pSrc, IPersonRecord pDest)
         {
             // All four profile fields are overwritten, including null values.
-            pDest.Surname(pSrc.Surname());
-            pDest.GivenName(pSrc.GivenName());
-            pDest.BirthDate(pSrc.BirthDate());
-            pDest.MiddleName(pSrc.MiddleName());
+            pDest.Surname = pSrc.Surname;
+            pDest.GivenName = pSrc.GivenName;
+            pDest.BirthDate = pSrc.BirthDate;
+            pDest.MiddleName = pSrc.MiddleName;
         }
     }
 }
