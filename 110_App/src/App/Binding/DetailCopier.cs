@@ -8,11 +8,11 @@ namespace App.Binding
         public static void CopyDetail(ITextFields pSrc, ITextFields pDest)
         {
             // All five text fields are overwritten, including with null values.
-            pDest.Header(pSrc.Header());
-            pDest.Footer(pSrc.Footer());
-            pDest.Subtitle(pSrc.Subtitle());
-            pDest.Remarks(pSrc.Remarks());
-            pDest.Notes(pSrc.Notes());
+            pDest.Header = pSrc.Header;
+            pDest.Footer = pSrc.Footer;
+            pDest.Subtitle = pSrc.Subtitle;
+            pDest.Remarks = pSrc.Remarks;
+            pDest.Notes = pSrc.Notes;
         }
     }
 }
