@@ -176,7 +176,7 @@ namespace App.Binding
                     }
                     else if (StringTable.FaxElement() == pReader.Name)
                     {
-                        if (pReader.Read() && pReader.NodeType == XmlNodeType.Text)
+                        if (!pReader.IsEmptyElement && pReader.Read() && pReader.NodeType == XmlNodeType.Text)
                         {
                             ((IContactDetails)pObject).Fax(pReader.Value);
                         }
@@ -343,10 +343,13 @@ namespace App.Binding
                 // DateTime.TryParse, so both depend on the current culture matching.
                 pWriter.WriteElementString(StringTable.DeadlineElement(), pDetails.Deadline().ToString());
                 pWriter.WriteElementString(StringTable.HeaderElement(), pDetails.Header());
-                pWriter.WriteElementString(StringTable.ProfileSurnameElement(), pDetails.Profile().Surname());
-                pWriter.WriteElementString(StringTable.ProfileGivenNameElement(), pDetails.Profile().GivenName());
-                pWriter.WriteElementString(StringTable.ProfileMiddleNameElement(), pDetails.Profile().MiddleName());
-                pWriter.WriteElementString(StringTable.ProfileBirthDateElement(), pDetails.Profile().BirthDate().ToString());
+                if (pDetails.Profile() != null)
+                {
+                    pWriter.WriteElementString(StringTable.ProfileSurnameElement(), pDetails.Profile().Surname());
+                    pWriter.WriteElementString(StringTable.ProfileGivenNameElement(), pDetails.Profile().GivenName());
+                    pWriter.WriteElementString(StringTable.ProfileMiddleNameElement(), pDetails.Profile().MiddleName());
+                    pWriter.WriteElementString(StringTable.ProfileBirthDateElement(), pDetails.Profile().BirthDate().ToString());
+                }
                 pWriter.WriteElementString(StringTable.LabelElement(), pDetails.GetLabel());
                 pWriter.WriteElementString(StringTable.CommentElement(), pDetails.Comment());
                 // Only the alias is written under the contact element. On reading, the contact
