@@ -528,6 +528,8 @@ namespace App.Bridge
                 // With no HTTP response at all, as on DNS or connection failure, the status is
                 // reported as 0.
                 statusCode = errorResponse == null ? (HttpStatusCode)0 : errorResponse.StatusCode;
+                if (ex.Response != null)
+                    ex.Response.Close();
                 // The body of the error response is not read; the exception carries a fixed string
                 // instead.
                 throw LogException(new HttpResponseException(StringTable.bFC(), request.RequestUri.OriginalString, statusCode, StringTable.ao(), ex));
