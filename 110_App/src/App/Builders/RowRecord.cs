@@ -50,8 +50,10 @@ namespace App.Builders
                         // For this one field name the text is read from a column of the underlying
                         // data table, and it stays empty when that column is absent.
                         if (cell.FieldName == StringTable.aba()) {
-                            if (rows[Row.Index].Table.Columns.Contains(StringTable.abA())) {
-                                text = rows[Row.Index][StringTable.abA()].ToString();
+                            object source = Row.SourceObject;
+                            System.Data.DataRow dataRow = source is System.Data.DataRowView ? ((System.Data.DataRowView)source).Row : source as System.Data.DataRow;
+                            if (dataRow != null && dataRow.Table.Columns.Contains(StringTable.abA())) {
+                                text = dataRow[StringTable.abA()].ToString();
                             }
                         }
                         else {
