@@ -140,7 +140,7 @@ namespace App.Builders
 		/// </summary>
 		public static new bool AddItem(NamedGroup group)
 		{
-			ExpressionNode cell;
+			ValueCell cell;
 			bool result;
 			// The exact type check rejects subclasses of ValueCell. An empty group with a matching
 			// label and count would fail at Items[0].
