@@ -145,9 +145,8 @@ namespace App.Calendar2
             foreach (Interop.Mimelio.Subsidiary.Model.MimelioControlPerson current in persons)
             {
                 var candidate = current;
-                // This only finds the first kept entry with the same INN. If that one differs in
-                // name while a later kept entry matches, the candidate is still added.
-                Interop.Mimelio.Subsidiary.Model.MimelioControlPerson existing = result.FirstOrDefault(item => candidate.Inn == item.Inn);
+                // This finds a kept entry with the same INN and the same full name, if there is one.
+                Interop.Mimelio.Subsidiary.Model.MimelioControlPerson existing = result.FirstOrDefault(item => candidate.Inn == item.Inn && Interop.Mimelio.Subsidiary.Model.MimelioControlPerson.EqualByFullname(candidate, item));
 
                 if (existing == null || Interop.Mimelio.Subsidiary.Model.MimelioControlPerson.EqualByFullname(candidate, existing) == false)
                 {
