@@ -260,9 +260,9 @@ namespace Answers
             else
             {
                 string url_current = url.AbsoluteUri.ToLower();
-                string url_start = GetCheckUrl(nextAction).ToLower();
+                string url_start = GetCheckUrl(nextAction)?.ToLower();
 
-                if (url_current.Contains(url_start) && currentAction.Status == ElrolorActionStatus.CheckScriptExecutionAfterProcess)
+                if (!string.IsNullOrEmpty(url_start) && url_current.Contains(url_start) && currentAction.Status == ElrolorActionStatus.CheckScriptExecutionAfterProcess)
                 {
                     currentAction.Status = ElrolorActionStatus.ActionExecuted;
                     actionContainer.SetNextAction();
