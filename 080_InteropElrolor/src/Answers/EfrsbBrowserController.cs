@@ -26,53 +26,60 @@ namespace Answers
 
         internal virtual async void DispatchActionAsync(string URL, ElrolorActionController ActionBinding)
         {
-            var targetUrl = new Uri(URL);
-            ElrolorActionChain actionContainer = ActionBinding.CurrentActionChain;
-            ElrolorAction currentAction = actionContainer.CurrentAction;
-
-            // Handlers may advance the chain with SetNextAction on the same page load, so the loop
-            // runs again for the new current action until a pass leaves it unchanged.
-            do
+            try
             {
-                if (currentAction != actionContainer.CurrentAction)
-                    currentAction = actionContainer.CurrentAction;
+                var targetUrl = new Uri(URL);
+                ElrolorActionChain actionContainer = ActionBinding.CurrentActionChain;
+                ElrolorAction currentAction = actionContainer.CurrentAction;
 
-                // Any address containing "error", in any case and anywhere in the URL, fails the
-                // current action and sends the browser back to the host page.
-                if (URL.ToLower().Contains("error"))
+                // Handlers may advance the chain with SetNextAction on the same page load, so the loop
+                // runs again for the new current action until a pass leaves it unchanged.
+                do
                 {
-                    currentAction.Status = ElrolorActionStatus.ActionError;
+                    if (currentAction != actionContainer.CurrentAction)
+                        currentAction = actionContainer.CurrentAction;
 
-                    StringBuilder sb = new StringBuilder();
-                    sb.Append("Произошла ошибка при попытке заполнить сообщение ЕФРСБ.");
-                    sb.AppendFormat(" Ссылка: {0}", URL);
-                    sb.AppendFormat(", Этап на котором произошла ошибка: {0}", currentAction?.SystemName);
-                    sb.AppendFormat(", Конечный этап: {0}", actionContainer?.UserSelectedAction?.SystemName);
-                    sb.Append(".");
+                    // Any address containing "error", in any case and anywhere in the URL, fails the
+                    // current action and sends the browser back to the host page.
+                    if (URL.ToLower().Contains("error"))
+                    {
+                        currentAction.Status = ElrolorActionStatus.ActionError;
 
-                    log.Error(sb.ToString());
+                        StringBuilder sb = new StringBuilder();
+                        sb.Append("Произошла ошибка при попытке заполнить сообщение ЕФРСБ.");
+                        sb.AppendFormat(" Ссылка: {0}", URL);
+                        sb.AppendFormat(", Этап на котором произошла ошибка: {0}", currentAction?.SystemName);
+                        sb.AppendFormat(", Конечный этап: {0}", actionContainer?.UserSelectedAction?.SystemName);
+                        sb.Append(".");
 
-                    RaiseBrowserNavigating(ActionBinding.HostName);
+                        log.Error(sb.ToString());
+
+                        RaiseBrowserNavigating(ActionBinding.HostName);
+                    }
+                    else if (currentAction.Status != ElrolorActionStatus.ActionError)
+                    {
+                        // Order matters. Actions matched by name are handled before the CreateMessage
+                        // path check, so they take priority even when that page is loaded.
+                        if (currentAction.SystemName == "LoginNew")
+                            await HandleLoginAsync(targetUrl, ActionBinding);
+                        else if (IsMessageTypeAction(currentAction))
+                            await HandleMessageTypeAsync(targetUrl, ActionBinding);
+                        else if(currentAction.SystemName == "FillManagerInfoOnEFRSBNew")
+                            await RunActionScriptAsync(ActionBinding);
+                        else if (targetUrl.LocalPath.Equals("/BACKOFFICE/ArbitrManager/CreateMessage.aspx", StringComparison.OrdinalIgnoreCase))
+                            await HandleCreateMessageAsync(targetUrl, ActionBinding);
+                        else if (currentAction.SystemName == "FinalReportNew")
+                            await HandleFinalReportAsync(targetUrl, ActionBinding);
+                        else
+                            await HandleChainNavigationAsync(targetUrl, ActionBinding);
+                    }
                 }
-                else if (currentAction.Status != ElrolorActionStatus.ActionError)
-                {
-                    // Order matters. Actions matched by name are handled before the CreateMessage
-                    // path check, so they take priority even when that page is loaded.
-                    if (currentAction.SystemName == "LoginNew")
-                        await HandleLoginAsync(targetUrl, ActionBinding);
-                    else if (IsMessageTypeAction(currentAction))
-                        await HandleMessageTypeAsync(targetUrl, ActionBinding);
-                    else if(currentAction.SystemName == "FillManagerInfoOnEFRSBNew")
-                        await RunActionScriptAsync(ActionBinding);
-                    else if (targetUrl.LocalPath.Equals("/BACKOFFICE/ArbitrManager/CreateMessage.aspx", StringComparison.OrdinalIgnoreCase))
-                        await HandleCreateMessageAsync(targetUrl, ActionBinding);
-                    else if (currentAction.SystemName == "FinalReportNew")
-                        await HandleFinalReportAsync(targetUrl, ActionBinding);
-                    else
-                        await HandleChainNavigationAsync(targetUrl, ActionBinding);
-                }
+                while (currentAction != actionContainer.CurrentAction);
             }
-            while (currentAction != actionContainer.CurrentAction);
+            catch (Exception ex)
+            {
+                log.Error(ex);
+            }
         }
 
         /// <summary>
