@@ -642,9 +642,8 @@ namespace Interop.Elrolor.Controller
                 checkedCreditor.DateIn = claim.DateIn;
                 checkedCreditor.Creditor = creditorModel;
                 // The debt sum and the sanction sum are computed on their own. A part-1 claim with
-                // a non-voting commitment in queue 3, 10, 41 or 50 is dropped from the debt sum
-                // and added to the sanction sum. A part-1 claim with a non-voting commitment in
-                // queue 42, 43 or 44 is counted in both.
+                // a non-voting commitment in queue 3, 10, 41, 42, 43, 44 or 50 is dropped from the
+                // debt sum and added to the sanction sum.
                 checkedCreditor.PrincipalDebtSum = GetPrincipalDebtSum(cg, commitments);
                 checkedCreditor.FinancialSanctionsSum = GetFinancialSanctionsSum(cg, commitments);
                 checkedCreditor.OccurrenceReason = GetOccurrenceReason(cg);
