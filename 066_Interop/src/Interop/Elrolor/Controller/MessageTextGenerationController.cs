@@ -813,7 +813,9 @@ namespace Interop.Elrolor.Controller
 
             // This is the undeclined name, used as the subject of the discharge sentence, while
             // debtorString is the genitive form.
-            var debtorFullName = StringUtils.FullName(debtorRow.first_name, debtorRow.middle_name, debtorRow.last_name);
+            var debtorFullName = StringUtils.FullName(debtorRow.Isfirst_nameNull() ? string.Empty : debtorRow.first_name,
+                                                      debtorRow.Ismiddle_nameNull() ? string.Empty : debtorRow.middle_name,
+                                                      debtorRow.Islast_nameNull() ? string.Empty : debtorRow.last_name);
             var fioDeclensioned = DebtorDeclension.GetNameDeclension(debtorRow);
             var debtorString = TextExtensions.FormatByCase(fioDeclensioned, Padezh.Родительный).Trim();
 
@@ -1299,14 +1301,15 @@ namespace Interop.Elrolor.Controller
             var sb = new StringBuilder();
             var procedureType = ManagerTitleController.GetProcedureType(manProcRow);
             ContactDS.ContactRow contactRow = null;
-            // An empty contact or debtor id leaves the row null. The field reads below then throw
-            // before the null check at 1246 is reached.
+            // An empty contact or debtor id leaves the row null, and the message is left empty.
             if (manProcRow.contact_id != Guid.Empty)
                 contactRow = BO.ContactBO.GetById(manProcRow.contact_id).Contact[0];
 
             DeptorDS.DeptorRow debtorRow = null;
             if (manProcRow.deptor_id != Guid.Empty)
                 debtorRow = BO.DeptorBO.GetById(manProcRow.deptor_id).Deptor[0];
+            if (debtorRow == null || contactRow == null)
+                return sb.ToString();
 
             var debtorString = HRULE16;
             // For individual procedures the debtor name is declined into the genitive. For
