@@ -65,9 +65,9 @@ namespace Interop.Elrolor
         }
 
         /// <summary>
-        /// Matching is a case-insensitive substring test, so the name also matches any resource
-        /// that contains it. The first match in manifest order wins, and an empty string is
-        /// returned when none match.
+        /// Matching is a case-insensitive test against each dot-separated segment of the resource
+        /// name. The first match in manifest order wins, and an empty string is returned when
+        /// none match.
         /// </summary>
         public string GetCurActionScriptByType(string name)
         {
@@ -75,7 +75,7 @@ namespace Interop.Elrolor
             string scriptString = "";
             foreach (string resourceName in _assembly.GetManifestResourceNames())
             {
-                if (resourceName.ToLower().IndexOf(name.ToLower()) != -1)
+                if (resourceName.Split('.').Any(s => string.Equals(s, name, StringComparison.OrdinalIgnoreCase)))
                 {
                     System.IO.Stream resFileStream = _assembly.GetManifestResourceStream(resourceName);
                     System.IO.StreamReader reader = new System.IO.StreamReader(resFileStream);
