@@ -90,8 +90,13 @@ namespace Interop.Elrolor
 
         private bool IsLegalEFRSBLocation(string url)
         {
-            return url.StartsWith(Controller.HostName) ||
-                   url == BROWSER_EMPTY_PAGE;
+            if (url == BROWSER_EMPTY_PAGE)
+                return true;
+            var host = Controller.HostName;
+            // The host has to end where the configured one does, so a longer host name that only
+            // begins with it is not taken.
+            return url.StartsWith(host) &&
+                   (url.Length == host.Length || host.EndsWith("/") || "/?#".IndexOf(url[host.Length]) != -1);
         }
 
         /// <summary>
