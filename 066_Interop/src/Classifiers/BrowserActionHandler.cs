@@ -40,58 +40,65 @@ namespace Classifiers
 
         internal async void FillMessageAsync(String url, ElrolorActionController controller)
         {
-            var eUri = new Uri(url);
-            var ActionChain = controller.CurrentActionChain;
-            var caction = ActionChain.CurrentAction;
-            do
+            try
             {
-                // The loop repeats only when a handler advanced the chain with SetNextAction; the
-                // new current action is then handled against the same page address, so a step
-                // whose URL matches the page already loaded runs without waiting for another
-                // navigation.
-                if (caction != ActionChain.CurrentAction)            
-                    caction = ActionChain.CurrentAction;
-                
-                //Если попали на недопустимую страницу ЕФРСБ
-                if (url.ToLower().Contains("error"))
+                var eUri = new Uri(url);
+                var ActionChain = controller.CurrentActionChain;
+                var caction = ActionChain.CurrentAction;
+                do
                 {
-                    caction.Status = ElrolorActionStatus.ActionError;
+                    // The loop repeats only when a handler advanced the chain with SetNextAction; the
+                    // new current action is then handled against the same page address, so a step
+                    // whose URL matches the page already loaded runs without waiting for another
+                    // navigation.
+                    if (caction != ActionChain.CurrentAction)            
+                        caction = ActionChain.CurrentAction;
                 
-                    var strBld = new StringBuilder();
-                    strBld.Append("Произошла ошибка при попытке заполнить сообщение ЕФРСБ.");
-                    strBld.AppendFormat(" Ссылка: {0}", url);
-                    strBld.AppendFormat(", Этап на котором произошла ошибка: {0}", caction?.SystemName);
-                    strBld.AppendFormat(", Конечный этап: {0}", ActionChain?.UserSelectedAction?.SystemName);
-                    strBld.Append(".");
-                    log.Error(strBld.ToString());  
+                    //Если попали на недопустимую страницу ЕФРСБ
+                    if (url.ToLower().Contains("error"))
+                    {
+                        caction.Status = ElrolorActionStatus.ActionError;
+                
+                        var strBld = new StringBuilder();
+                        strBld.Append("Произошла ошибка при попытке заполнить сообщение ЕФРСБ.");
+                        strBld.AppendFormat(" Ссылка: {0}", url);
+                        strBld.AppendFormat(", Этап на котором произошла ошибка: {0}", caction?.SystemName);
+                        strBld.AppendFormat(", Конечный этап: {0}", ActionChain?.UserSelectedAction?.SystemName);
+                        strBld.Append(".");
+                        log.Error(strBld.ToString());  
                     
-                    // Sends the browser to the controller's host after an error page. The continue
-                    // jumps to the while condition, and the chain has not advanced, so the loop
-                    // ends here.
-                    BrowserNavigating?.Invoke(controller.HostName);
-                    continue;
-                }
+                        // Sends the browser to the controller's host after an error page. The continue
+                        // jumps to the while condition, and the chain has not advanced, so the loop
+                        // ends here.
+                        BrowserNavigating?.Invoke(controller.HostName);
+                        continue;
+                    }
 
-                // A step that has already failed is never retried on a later navigation; the loop
-                // exits because the current action is unchanged.
-                if (caction.Status == ElrolorActionStatus.ActionError)                
-                    continue;
+                    // A step that has already failed is never retried on a later navigation; the loop
+                    // exits because the current action is unchanged.
+                    if (caction.Status == ElrolorActionStatus.ActionError)                
+                        continue;
                 
-                if(caction.SystemName == "LoginNew")
-                    await EnterLoginDataAsync(eUri, controller);
-                else if (IsChooseMessageType(caction))                
-                    await EnterDataInFieldsAsync(eUri, controller);
+                    if(caction.SystemName == "LoginNew")
+                        await EnterLoginDataAsync(eUri, controller);
+                    else if (IsChooseMessageType(caction))                
+                        await EnterDataInFieldsAsync(eUri, controller);
                                     
-                else if (caction.SystemName == "FillManagerInfoOnEFRSBNew")                
-                    await FillDefaultManagerInfoAsync(controller);                
-                else if (eUri.LocalPath.Equals("/BACKOFFICE/ArbitrManager/CreateMessage.aspx", StringComparison.OrdinalIgnoreCase))                
-                    await FillDateFormAsync(eUri, controller);                
-                else if (caction.SystemName == "FinalReportNew")                
-                    await UncheckRegistry(eUri, controller);                            
-                else                
-                    await AppendTextAreaFieldAsync(eUri, controller);
+                    else if (caction.SystemName == "FillManagerInfoOnEFRSBNew")                
+                        await FillDefaultManagerInfoAsync(controller);                
+                    else if (eUri.LocalPath.Equals("/BACKOFFICE/ArbitrManager/CreateMessage.aspx", StringComparison.OrdinalIgnoreCase))                
+                        await FillDateFormAsync(eUri, controller);                
+                    else if (caction.SystemName == "FinalReportNew")                
+                        await UncheckRegistry(eUri, controller);                            
+                    else                
+                        await AppendTextAreaFieldAsync(eUri, controller);
 
-            } while (caction != ActionChain.CurrentAction);
+                } while (caction != ActionChain.CurrentAction);
+            }
+            catch (Exception ex)
+            {
+                log.Error(ex);
+            }
         }
 
         private Boolean IsChooseMessageType(ElrolorAction caction)
@@ -164,11 +171,10 @@ namespace Classifiers
                 // only has to appear somewhere in the current address, and extra query parameters
                 // still match.
                 var absoluteUri = eUri.AbsoluteUri.ToLower();
-                // GetNextAction returning null makes GetUrlForActionAction return null, and
-                // ToLower then throws; this handler assumes the message type choice is never the
-                // last step.
-                var nextUri = GetUrlForActionAction(nextAction).ToLower();
-                if (absoluteUri.Contains(nextUri) && caction.Status == ElrolorActionStatus.CheckScriptExecutionAfterProcess)
+                // GetNextAction returning null makes GetUrlForActionAction return null, and the
+                // step is then never completed here.
+                var nextUri = GetUrlForActionAction(nextAction)?.ToLower();
+                if (!string.IsNullOrEmpty(nextUri) && absoluteUri.Contains(nextUri) && caction.Status == ElrolorActionStatus.CheckScriptExecutionAfterProcess)
                 {
                     caction.Status = ElrolorActionStatus.ActionExecuted;
                     ActionChain.SetNextAction();
