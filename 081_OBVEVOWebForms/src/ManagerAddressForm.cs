@@ -17,7 +17,7 @@ namespace OBVEVO.WebForms
         public ManagerAddressForm(string addressModel, string licenseId = "")
         {
             InitializeComponent();
-            AutoScaleDimensions = new SizeF(400F, 436F);
+            AutoScaleDimensions = new SizeF(96F, 96F);
             AutoScaleMode = AutoScaleMode.Dpi;
             _serializer = new JavaScriptSerializer();
             AddressModelString = addressModel;
