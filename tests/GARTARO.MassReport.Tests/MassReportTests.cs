@@ -65,4 +65,15 @@ public class MassReportTests : IClassFixture<SchemaDatabase>
             Assert.Equal(_stored, Assert.Single(stored).ManProcId);
         }
     }
+
+    [Fact]
+    public void A_report_saved_with_no_period_end_updates_the_current_quarter_s_row()
+    {
+        using (var conn = _db.Open())
+        {
+            var dao = new MassReportDAO(conn);
+            dao.CreateOrUpdate(new Report { ManProcId = _stored, Status = ReportStatus.Ready, StoredDate = DateTime.Today, ReadyDate = DateTime.Today, FileName = "2024_2кв_Петров", AttachmentsJson = "[]" }, _user);
+            Assert.Equal(ReportStatus.Ready, dao.GetByCustomKey(_stored, _quarter.EndDate).Status);
+        }
+    }
 }
