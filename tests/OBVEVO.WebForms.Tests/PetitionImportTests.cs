@@ -60,6 +60,15 @@ public class PetitionImportTests : IDisposable
     }
 
     [Fact]
+    public void PetitionSumsKeepTheirFractionInACultureWithADecimalDot()
+    {
+        CultureInfo.DefaultThreadCurrentCulture = new CultureInfo("en-US");
+        Run("770100000101");
+
+        Assert.Equal(1500.50, Assert.Single(ItemListBO.GetListForKMAndIG(_manProcId).ItemList).item_sum);
+    }
+
+    [Fact]
     public void PetitionOfAnotherInnChangesNothing()
     {
         var import = Run("500100000202");
