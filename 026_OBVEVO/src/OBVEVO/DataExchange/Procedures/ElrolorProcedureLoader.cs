@@ -100,13 +100,13 @@ namespace OBVEVO.DataExchange.Procedures
                 IsActive = true,
                 ManagerName = managerName,
                 ManagerInn = managerInn,
-                DebtorName = row.Должник.Наименование,
-                Inn = row.Должник.ИНН,
-                Ogrn = row.Должник.ОГРН,
-                Snils = row.Должник.СНИЛС,
-                CaseNumber = row.Номера_судебных_дел[0],
+                DebtorName = row.Должник?.Наименование,
+                Inn = row.Должник?.ИНН,
+                Ogrn = row.Должник?.ОГРН,
+                Snils = row.Должник?.СНИЛС,
+                CaseNumber = row.Номера_судебных_дел?.FirstOrDefault() ?? string.Empty,
                 ProcedureTypeId = GetProcedureType(row.Тип_процедуры),
-                DebtorAddress = row.Должник.Адрес,
+                DebtorAddress = row.Должник?.Адрес,
                 InAma = false
             };
 
