@@ -56,13 +56,13 @@ namespace OBVEVO.DataExchange.Utility
             }
         }
         /// <summary>
-        /// Extracts a zip stream through a temporary file in a "tempZip" folder under the current
-        /// working directory, which is deleted afterwards with everything in it.
+        /// Extracts a zip stream through a temporary file in a folder of its own under "tempZip" in
+        /// the current working directory, which is deleted afterwards with everything in it.
         /// </summary>
         public static void UnZipFile(Stream downloadedZipStream, string extractDir)
         {
             string tempZipName = "tempZip.zip";
-            string directoryForTempZipFile = "tempZip";
+            string directoryForTempZipFile = Path.Combine("tempZip", Guid.NewGuid().ToString("N"));
             string zipPath = Path.Combine(directoryForTempZipFile, tempZipName);
 
             CreateDirectoryIfNotExists(directoryForTempZipFile);
@@ -71,7 +71,7 @@ namespace OBVEVO.DataExchange.Utility
 
             UnZipFile(zipPath, extractDir);
 
-            if (Directory.Exists("tempZip"))
+            if (Directory.Exists(directoryForTempZipFile))
                 Directory.Delete(directoryForTempZipFile, true);
         }
         /// <summary>
