@@ -38,7 +38,7 @@ public partial class DeliveryDetails
     /// <summary>
     /// СНИЛС адресата
     /// </summary>
-    [StringLength(11, MinimumLength = 11)]
+    [StringLength(14, MinimumLength = 11)]
     [RegularExpression(@"^\d{3}-?\d{3}-?\d{3} ?\d{2}$", ErrorMessage = "Неверный формат СНИЛС")]
     public string? SNILS { get; set; }
 
