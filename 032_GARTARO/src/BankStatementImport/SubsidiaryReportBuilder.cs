@@ -134,7 +134,7 @@ namespace BankStatementImport
 
             if (subsidiaryItem.СуммаТребований != null)
             {
-                eventStaffCount += Math.Round(subsidiaryItem.СуммаТребований.Value / _divisor, _roundDecimals);
+                eventStaffCount += Math.Round(subsidiaryItem.СуммаТребований.Value / _divisor, _roundDecimals, MidpointRounding.AwayFromZero);
             }
         }
 
@@ -149,7 +149,7 @@ namespace BankStatementImport
         {
             if (controlPerson.ClaimSum != null)
             {
-                eventStaffCount += Math.Round(controlPerson.ClaimSum.Value / _divisor, _roundDecimals);
+                eventStaffCount += Math.Round(controlPerson.ClaimSum.Value / _divisor, _roundDecimals, MidpointRounding.AwayFromZero);
             }
 
             var prosecutionNames = controlPerson.ControlPersons
