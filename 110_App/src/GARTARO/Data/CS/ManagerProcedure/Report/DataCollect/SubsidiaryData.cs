@@ -103,7 +103,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             {
                 // The total adds each amount after rounding to the display precision, so it
                 // matches the sum of the printed values rather than the rounded raw sum.
-                totalSum += Math.Round(subsidiary.СуммаТребований.Value / _divisor, _roundDecimals);
+                totalSum += Math.Round(subsidiary.СуммаТребований.Value / _divisor, _roundDecimals, MidpointRounding.AwayFromZero);
             }
 
         }
@@ -117,7 +117,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             //sum
             if (prosecution.ClaimAmount() != null)
             {
-                totalSum += Math.Round(prosecution.ClaimAmount().Value / _divisor, _roundDecimals);
+                totalSum += Math.Round(prosecution.ClaimAmount().Value / _divisor, _roundDecimals, MidpointRounding.AwayFromZero);
             }
             var уровениПривлеченных = prosecution.Ordinal().Select(c => new GARTARO.Data.CS.ManagerProcedure.Report.Models.Привлечённое_лицо() { Наименование = c.Member().FullName() }).ToArray();
 
