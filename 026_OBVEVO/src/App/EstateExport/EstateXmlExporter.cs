@@ -340,13 +340,13 @@ namespace App.EstateExport
                     },
                     Сумма_задолженности = !listRow.IsSummNull() ? listRow.Summ : 0.00,
                     Сумма_задолженности_текущая = CalculateDebtRemainder( listRow ),
-                    Дата_возникновения = !listRow.IsDebtDateNull() ? listRow.DebtDate.ToString() : null,
+                    Дата_возникновения = !listRow.IsDebtDateNull() ? listRow.DebtDate.ToString( "dd.MM.yyyy" ) : null,
                     Основание = new Основание
                     {
                         Вид_документа = !listRow.Isdebt_document_reasonNull() ? listRow.debt_document_reason : null,
                         Номер_документа = !listRow.Isdebt_number_reasonNull() ? listRow.debt_number_reason : null,
                         Дата_документа = !listRow.Isdebt_date_reasonNull()
-                            ? listRow.debt_date_reason.ToString()
+                            ? listRow.debt_date_reason.ToString( "dd.MM.yyyy" )
                             : null
                     },
                     Оценочная_стоимость = !listRow.IsDebtValueNull() ? listRow.DebtValue : 0.00,
