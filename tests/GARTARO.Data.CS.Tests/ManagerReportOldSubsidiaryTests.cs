@@ -46,4 +46,29 @@ public class ManagerReportOldSubsidiaryTests : IClassFixture<SchemaDatabase>
             }
         }
     }
+
+    [Fact]
+    public void The_subsidiary_total_in_thousands_is_the_sum_of_the_shown_claims()
+    {
+        var manproc = _db.Procedure(Guid.NewGuid(), "ООО Должник", (int)DBCommon.ManagerProcedureType.CompetitiveProceedingsNew);
+        using (var conn = _db.Open())
+        {
+            DB.g_Connection = conn;
+            try
+            {
+                new ProsecutionBO(conn, manproc).UpdateOldProsecutions(new[] { new SubsidiaryInfo { Номер = 1, ПривлечённыеЛица = "Иванов И.И.",
+                    ДатаТребований = new DateTime(2019, 3, 15), СуммаТребований = 1000.50m, Результат = "Привлечь к субсидиарной ответственности" } });
+
+                // 1000.50 is 1.0005 in thousands: the claim shows 1.001, and the total must too.
+                var section = BankStatementImport.SubsidiaryReportBuilder.BuildSubsidiaryReport(OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(manproc).ManagerProcedure[0], true);
+
+                Assert.Equal(string.Format("{0:0.000}", 1.001m), Assert.Single(section.Список_субсидиарок).Сумма_требований);
+                Assert.Equal(string.Format("{0:0.000}", 1.001m), section.Сумма_требований);
+            }
+            finally
+            {
+                DB.g_Connection = null;
+            }
+        }
+    }
 }
