@@ -68,4 +68,29 @@ public class EfrsbDemandTests : IClassFixture<SchemaDatabase>
             Assert.Equal(2, dao.DoSelectCommandByManProcIdAndMessageType(manProcId, new short[] { 3, 5 }).EfrsbDemand.Count);
         }
     }
+
+    [Fact]
+    public void Saving_a_new_demand_beside_an_edited_one_stores_both()
+    {
+        var manProcId = Guid.NewGuid();
+        using (var conn = _db.Open())
+        {
+            var ds = new EfrsbDemandDS();
+            var notice = Add(ds, manProcId, Guid.NewGuid(), ItemType.CreditorsMeeting, 3, 0);
+            new EfrsbDemandDAO(conn).DoInsertCommand(ds);
+            ds.AcceptChanges();
+
+            // The dataset holds an edited demand and a new one: insert writes the new one, update
+            // the edit.
+            notice.message_number = "14650002";
+            var finish = Add(ds, manProcId, Guid.NewGuid(), ItemType.ProcedureFinish, 5, 21);
+            new EfrsbDemandDAO(conn).DoInsertCommand(ds);
+            new EfrsbDemandDAO(conn).DoUpdateCommand(ds);
+
+            var stored = new EfrsbDemandDAO(conn).DoSelectByManProcId(manProcId).EfrsbDemand;
+            Assert.Equal(2, stored.Count);
+            Assert.NotNull(stored.FindByid(finish.id));
+            Assert.Equal("14650002", stored.FindByid(notice.id).message_number);
+        }
+    }
 }
