@@ -668,16 +668,16 @@ namespace GARTARO.MassReport.Forms
             {
                 // The form stays disabled while the dialog is open and is enabled again in the
                 // continuation, however the dialog ends.
-                this.Enabled = false;
                 this.Invoke(new MethodInvoker(() =>
                 {
+                    this.Enabled = false;
                     _controllerProvider.OpenReportSentCreditorsForm(parsedReports, this);
                 }));
             });
 
             task.ContinueWith(t =>
             {
-                this.Enabled = true;
+                BeginInvoke(new MethodInvoker(() => this.Enabled = true));
                 if (t.IsFaulted)
                     InvokeScript("window.externalObj.fail", new object[] { task.Id.ToString() });
                 else
