@@ -212,7 +212,7 @@ Public Class ManagerDocumentRequestBuilder
             End If
             PDFUtils.MergeFromPDFToPDF(New String() {attachmentFile, pdfShallDeleted}, mergedPDfPath)
 
-            backupPDFPath = Path.Combine(Path.GetTempPath(), "doc_backup.pdf")
+            backupPDFPath = Path.Combine(Path.GetTempPath(), "doc_backup_" & Guid.NewGuid().ToString("N") & ".pdf")
 
             File.Copy(attachmentFile, backupPDFPath)
 
