@@ -199,7 +199,7 @@ Namespace CreditorClaims
 				PDFUtils.MergeFromPDFToPDF({documentFilePath,
 								pdfToAddUsed}, mergedPdfPath)
 
-				backupFilePath = Path.Combine(Path.GetTempPath(), "doc_backup.pdf")
+				backupFilePath = Path.Combine(Path.GetTempPath(), "doc_backup_" & Guid.NewGuid().ToString("N") & ".pdf")
 				File.Copy(documentFilePath, backupFilePath)
 
 				File.Copy(mergedPdfPath, documentFilePath, True)
