@@ -59,7 +59,7 @@ namespace OBVEVO.Domain.Debtor
         }
         public override int GetHashCode()
         {
-            return Lastname.GetHashCode() + Middlename.GetHashCode() + Firstname.GetHashCode();
+            return ToString().GetHashCode();
         }
     }
 }
