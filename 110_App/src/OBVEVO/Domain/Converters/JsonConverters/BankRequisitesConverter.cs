@@ -56,16 +56,10 @@ namespace OBVEVO.Domain.Converters.JsonConverters
 				// value cannot convert to a boolean.
 				if (jObj != null && jObj.ContainsKey("is_structured"))
 				{
-					if ((bool)jObj["is_structured"])
-					{
-						// This returns a new instance of the chosen type; the other keys of the
-						// loaded object are not copied into it.
-						return new BankStructured();
-					}
-					else
-					{
-						return new BankNonStructured();
-					}
+					// The other keys of the loaded object are read into the chosen type.
+					BankRequisites result = (bool)jObj["is_structured"] ? (BankRequisites)new BankStructured() : new BankNonStructured();
+					serializer.Populate(jObj.CreateReader(), result);
+					return result;
 				}
 			}
 			// An object without is_structured, or any other token, yields null.
