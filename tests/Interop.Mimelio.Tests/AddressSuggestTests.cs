@@ -1,4 +1,5 @@
 using Interop.Mimelio.MimelioClient;
+using Interop.Mimelio.MimelioClient.Model;
 using VendorServices;
 using Xunit;
 
@@ -22,6 +23,19 @@ namespace Interop.Mimelio.Tests
                 Assert.Equal("ул Ленина, д. 12, корп. 2, кв. 7, г Новосибирск, Новосибирская обл", request.GetInverseAddressForEnvelope(address));
                 Assert.Contains(server.Requests, r => r.StartsWith("GET /address/suggest?search=") && r.Contains("token=licence-id"));
             }
+        }
+
+        [Theory]
+        [InlineData("5", "5", "ул Ленина, д 5, кв 5")]
+        [InlineData("5", "15", "ул Ленина, д 5, корп 2, кв 15")]
+        public void Envelope_street_part_holds_the_house_and_flat_once_when_their_numbers_repeat(string house, string flat, string expected)
+        {
+            var address = new MimelioAddress
+            {
+                PostIndex = "630099", City = "г Новосибирск", Street = "ул Ленина", House = house, Block = flat == house ? "" : "2", Flat = flat,
+                FullAddress = "630099, г Новосибирск, " + expected,
+            };
+            Assert.Equal(expected, address.GetAAddress());
         }
 
         [Fact]
