@@ -37,6 +37,27 @@ namespace OBVEVO.Domain.Tests
             Assert.Equal("[]", back["уведомления"].ToString(Formatting.None));
         }
 
+        // A vote's candidates are stored with the meeting; only an empty candidate map is written
+        // as the empty default.
+        [Fact]
+        public void VoteCandidatesSurviveJson()
+        {
+            var question = Guid.NewGuid();
+            var vote = new OBVEVO.Domain.CreditorMeetings.Agenda.DefaultVote
+            {
+                Candidates = new Dictionary<Guid, OBVEVO.Domain.CreditorMeetings.Agenda.CreditorCandidate[]>
+                {
+                    [question] = new[] { new OBVEVO.Domain.CreditorMeetings.Agenda.CreditorCandidate { CandidateName = "Петров П. П.", VoteCount = "120" } },
+                },
+            };
+
+            var back = JsonConvert.DeserializeObject<OBVEVO.Domain.CreditorMeetings.Agenda.DefaultVote>(JsonConvert.SerializeObject(vote));
+
+            Assert.Equal("Петров П. П.", back.Candidates[question].Single().CandidateName);
+            Assert.Equal("[]", JObject.Parse(JsonConvert.SerializeObject(new OBVEVO.Domain.CreditorMeetings.Agenda.DefaultVote
+            { Candidates = new Dictionary<Guid, OBVEVO.Domain.CreditorMeetings.Agenda.CreditorCandidate[]>() }))["кандидаты"].ToString(Formatting.None));
+        }
+
         // Financial-analysis conclusions: the analysis fills what the report lacks without asking,
         // asks before it overrides a value, and the result is stored as JSON.
         [Fact]
