@@ -156,10 +156,10 @@ namespace OBVEVO.Reports.CS.ReportLib
 				if (_IsInterrupted()) { return; }
 				_controller.DoStep();
 
-				// In silence mode the HTML is produced but never opened.
-				if(!Config.TheInstance.SilenceMode)
+				// In silence mode the HTML is opened only to save it to the destination, and is never shown.
+				if(!Config.TheInstance.SilenceMode || dstFileName != String.Empty)
 				{
-					_veditor.ShowDocument = showDocument;
+					_veditor.ShowDocument = showDocument && !Config.TheInstance.SilenceMode;
 					_veditor.OpenHtml(tmp_xhtm_file_name, dstFileName, this._document.Name);
 				}
 
