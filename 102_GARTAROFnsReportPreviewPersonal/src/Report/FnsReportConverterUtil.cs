@@ -207,7 +207,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report
                 return "";
             else
             {
-                if (DateTime.TryParseExact(dateTimeString, expectedFormat, ruRU,
+                if (DateTime.TryParseExact(dateTimeString, expectedFormat.Replace("/", "'/'"), ruRU,
                                            DateTimeStyles.AllowLeadingWhite, out DateTime date))
                 {
                     return date.ToString("dd.MM.yyyy");
