@@ -823,10 +823,10 @@ namespace GARTARO.FnsReportPreviewPersonal.Report.Pesonal
                         item.ДатаПогаш = FnsReportConverterUtil.DateValideAndFormat(datePogash, false);                              
                     }
                     
-                    item.СуммПогаш = decimal.Parse(node.Погашено);
+                    item.СуммПогаш = string.IsNullOrEmpty(node.Погашено) ? 0 : decimal.Parse(node.Погашено);
                     // The percentage is truncated toward zero. For example, 99.9 gives "99", and
                     // 0.4 gives 0, which is left unset.
-                    int percent = (int)decimal.Parse(node.Процент_погашения);
+                    int percent = string.IsNullOrEmpty(node.Процент_погашения) ? 0 : (int)decimal.Parse(node.Процент_погашения);
                     if (percent != 0 && decimal.Parse(node.Процент_погашения) > decimal.Zero)
                     {
                         item.ПроцПогаш = percent.ToString();
