@@ -209,6 +209,11 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Forms
         {
             if (this != null)
             {
+                if (this.InvokeRequired)
+                {
+                    this.BeginInvoke(new MethodInvoker(EnableForm));
+                    return;
+                }
                 this.Cursor = Cursors.Default;
                 this.Enabled = true;
             }
