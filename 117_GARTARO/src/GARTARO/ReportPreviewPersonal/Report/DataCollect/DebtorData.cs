@@ -465,14 +465,14 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
                 // The middle name is inherited only when the first name is also blank. When a
                 // first name is given, the middle name is taken as stored, even if it is empty.
-                var first = prevFio.Firstname.Trim();
+                var first = (prevFio.Firstname ?? string.Empty).Trim();
                 if (string.IsNullOrEmpty(first))
                 {
                     first = nextFolowing.Имя.Trim();
 
                     xmlFio.Имя = first;
 
-                    var middle = prevFio.Middlename.Trim();
+                    var middle = (prevFio.Middlename ?? string.Empty).Trim();
                     if (string.IsNullOrEmpty(middle))
                     {
                         middle = nextFolowing.Отчество.Trim();
@@ -483,7 +483,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 else
                 {
                     xmlFio.Имя = first;
-                    xmlFio.Отчество = prevFio.Middlename.Trim() ?? string.Empty;
+                    xmlFio.Отчество = (prevFio.Middlename ?? string.Empty).Trim();
                 }
 
                 previousFIOs.Add(xmlFio);
