@@ -111,4 +111,26 @@ public class FnsReportConverterTests
         Assert.Equal("1", (string)report.Attribute("ТипПроц"));
         Assert.Equal("ООО Ромашка", (string)report.Element("СвДолж").Element("СвДолжЮЛ").Attribute("НаимОрг"));
     }
+
+    [Fact]
+    public void RegistryCreditorWithNothingRepaidYetIsWrittenForACitizenAndForACompany()
+    {
+        // Nothing repaid yet: the paid amount and the repayment percentage are empty.
+        var citizen = FnsReportValidator.loadAmaReport(Report.Replace(
+            "<Погашено>0</Погашено><Процент_погашения>0</Процент_погашения>", "<Погашено></Погашено><Процент_погашения></Процент_погашения>"));
+        var company = (GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ)new XmlSerializer(
+            typeof(GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ)).Deserialize(new StringReader(LegalReport.Replace(
+            "<Список_требований_кредиторов />", "<Список_требований_кредиторов><ТребованиеКредитора><Признак_кредитора>true</Признак_кредитора><Наименование>ООО Ромашка</Наименование>"
+            + "<Сумма>1000.50</Сумма><Погашено></Погашено><Процент_погашения></Процент_погашения><Дата_погашения></Дата_погашения></ТребованиеКредитора></Список_требований_кредиторов>")));
+
+        foreach (Файл document in new[] { FnsReportConverter.buildFnsFileDocument(citizen), FnsReportConverter.buildFnsFileDocument(company) })
+        {
+            var xml = new MemoryStream();
+            new XmlSerializer(document.GetType()).Serialize(xml, document);
+            xml.Position = 0;
+            Assert.Null(FnsReportConverter.validateByXsdScheme(xml));
+            XElement claim = XElement.Parse(Encoding.UTF8.GetString(xml.ToArray())).Element("Документ").Element("ОтчетАУ").Element("СвРазмТреб");
+            Assert.Equal("ООО Ромашка", (string)claim.Element("СвКредЮЛ").Attribute("НаимОрг"));
+        }
+    }
 }
