@@ -33,5 +33,7 @@ public class PermissionTests
         // Without a group, any of the user's roles may grant it; an unknown command grants nothing.
         Assert.True(PermissionChecker.IsOperationAvailable(employee, "UpdateCreditorMeeting"));
         Assert.False(PermissionChecker.IsOperationAvailable(employee, "NoSuchCommand"));
+        // With nobody logged in there is no user, and the answer is no.
+        Assert.False(PermissionChecker.IsOperationAvailable(null, "UpdateCreditorMeeting"));
     }
 }
