@@ -77,6 +77,33 @@ namespace OBVEVO.Reports.CS.ReportLib.Tests
         }
 
         [Fact]
+        public void HtmlFormReportsAreSavedToTheirDestinationInSilenceMode()
+        {
+            string dir = NewFolder();
+            File.WriteAllText(Path.Combine(dir, "meta-inf.xml"), "<documents>"
+                + "<document id=\"test::note\" name=\"Справка\"><form>note.xsl</form><engine>WORD_XSLT</engine></document>"
+                + "<document id=\"test::sheet\" name=\"Ведомость\"><form>note.xsl</form><engine>EXCEL_XSLT</engine></document></documents>");
+            File.WriteAllText(Path.Combine(dir, "note.xml"), "<elements><element id=\"ДОЛЖНИК\"/></elements>");
+            File.WriteAllText(Path.Combine(dir, "sheet.xml"), "<elements><element id=\"ДОЛЖНИК\"/></elements>");
+            File.WriteAllText(Path.Combine(dir, "note.xsl"), "<xsl:stylesheet version=\"1.0\" xmlns:xsl=\"http://www.w3.org/1999/XSL/Transform\"><xsl:template match=\"/\">"
+                + "<html><body><table><tr><td>Справка о должнике</td></tr></table></body></html></xsl:template></xsl:stylesheet>");
+            Config.TheInstance.TplDir = dir;
+            Config.TheInstance.TmpDir = dir;
+            Config.TheInstance.AppPrefix = "LORDATEC";
+            Config.TheInstance.SilenceMode = true;
+            ElementFactory.TheInstance.Register("должник", typeof(EDebtor));
+            DocumentFactory.TheInstance.Reset();
+            DocumentFactory.TheInstance.LoadDocumentMetainfo();
+
+            foreach (var (id, file) in new[] { ("test::note", "Справка.doc"), ("test::sheet", "Ведомость.xls") })
+            {
+                string result = Path.Combine(dir, file);
+                Assert.False(new GenerationController(DocumentFactory.TheInstance.Produce(id, "ООО «Ромашка»"), false, result, false).Generate());
+                Assert.True(File.Exists(result), file);
+            }
+        }
+
+        [Fact]
         public void TrialPdfIsWatermarkedAndProtected()
         {
             string dir = NewFolder();
