@@ -46,7 +46,7 @@ public static class NumberFormatter
             int умн = поТысячам ? 1000 : 100;
             // Truncates toward zero at the displayed precision: 2.789 with two decimals gives 2.78
             // and -2.789 gives -2.78, so format rounding never increases the value.
-            vЗначение = Math.Sign(vЗначение) * Math.Floor(Math.Abs(vЗначение) * умн) / умн;
+            vЗначение = Math.Sign(vЗначение) * (double)(Math.Floor((decimal)Math.Abs(vЗначение) * умн) / умн);
         }
         return string.Format(выв, vЗначение);
     }
