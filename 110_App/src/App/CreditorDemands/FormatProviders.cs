@@ -30,8 +30,7 @@ public class DateTimeFormatter : IFormatProvider, ICustomFormatter
             }
             return string.Empty;
         }
-        // Throws NullReferenceException on a null arg.
-        return arg.ToString();
+        return arg == null ? string.Empty : arg.ToString();
     }
 }
 
@@ -60,6 +59,6 @@ public class DecimalFormatter : IFormatProvider, ICustomFormatter
             }
             return string.Empty;
         }
-        return arg.ToString();
+        return arg == null ? string.Empty : arg.ToString();
     }
 }
