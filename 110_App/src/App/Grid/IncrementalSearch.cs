@@ -166,9 +166,7 @@ namespace App.Grid {
                 }
             }
             SelectFirstMatch();
-            // Called with no null check, so a MatchesFound handler must be added before any search
-            // runs.
-            matchesFound.Invoke(matches.Count);
+            matchesFound?.Invoke(matches.Count);
         }
 
         private void Highlight(Xceed.Grid.DataRow row, bool isMatch) {
