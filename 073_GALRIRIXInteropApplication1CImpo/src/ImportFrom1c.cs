@@ -404,9 +404,12 @@ namespace GALRIRIX.Interop.Application1C.Import
 		{
 			// The worker is paused while the dialog is open, so no further items are imported
 			// during the confirmation.
-			CurrentThread.Suspend();
+			bool running = CurrentThread != null && CurrentThread.IsAlive;
+			if (running)
+				CurrentThread.Suspend();
 			ThreadCanceled = OBVEVO.Common.Alert.YesNo(form, "Вы действительно хотите прервать процесс?");
-			CurrentThread.Resume();
+			if (running)
+				CurrentThread.Resume();
 			Cancel(ThreadCanceled);
 		}
 
