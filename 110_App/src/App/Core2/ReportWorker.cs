@@ -46,9 +46,18 @@ namespace App.Core2
         public virtual void PrepareForm(Form form)
         {
             // The work thread is paused while the user answers the yes/no question, then resumed.
-            this.WorkThread.Suspend();
+            bool running = this.WorkThread != null && this.WorkThread.IsAlive;
+            if (running) {
+                this.WorkThread.Suspend();
+            }
             this.UseSecondary = MessageDialogs.AskYesNo(form, StringTable.MW());
-            this.WorkThread.Resume();
+            if (running) {
+                this.WorkThread.Resume();
+            }
+            if (this.UseSecondary && this.SecondaryThread != null
+                && (this.SecondaryThread.ThreadState & System.Threading.ThreadState.Unstarted) != 0) {
+                this.SecondaryThread.Start();
+            }
         }
 
         /// <summary>
