@@ -382,9 +382,12 @@ namespace App.Processing
         public override void PrepareForm(System.Windows.Forms.Form oControl)
         {
             // The worker is paused for as long as the modal question is shown.
-            WorkThread.Suspend();
+            bool running = WorkThread != null && WorkThread.IsAlive;
+            if (running)
+                WorkThread.Suspend();
             UseSecondary = MessageDisplay.ConfirmYesNo(oControl, StringTable.PrepareFormQuestion());
-            WorkThread.Resume();
+            if (running)
+                WorkThread.Resume();
             // A Yes answer stops the worker through Release.
             this.CloseIf(UseSecondary);
         }
