@@ -134,7 +134,7 @@ namespace App.CreditorDemands
         public static ProgressForm CreateWithCloseButton()
         {
             ProgressForm pd = new ProgressForm();
-            pd.closeButton.Visible = true;
+            pd.PositionButtons();
             return pd;
         }
 
@@ -347,6 +347,11 @@ namespace App.CreditorDemands
 			// paused and Completed carries cancelled.
 			progressChangedEventArgs.Succeeded = paused;
 			progressChangedEventArgs.Completed = cancelled;
+			if(InvokeRequired)
+			{
+				Invoke(new EntryHandler(OnProgress), progressChangedEventArgs);
+				return;
+			}
 			
 			ProgressTask localProcedure = progressChangedEventArgs as ProgressTask;
 			// After detached is set by form closing, controls are no longer touched, though the
@@ -565,8 +570,11 @@ namespace App.CreditorDemands
 		/// </summary>
 		public void RunTask()
 		{
-			raiseAborted();
-			println(StringTable.CachedString917(), StringTable.CachedString918());
+			Invoke((MethodInvoker)delegate
+			{
+				raiseAborted();
+				println(StringTable.CachedString917(), StringTable.CachedString918());
+			});
 			procedure.go();
 			showFinished();
 		}
