@@ -204,6 +204,11 @@ namespace OBVEVO.Common.CS.UI.Controls
     {
       SetValue(ProviderProperty, value);
     }
+    public MaskedTextBox()
+    {
+      // Each box gets its own provider so text and settings are not shared between instances.
+      this.SetProvider(new MaskedTextProvider("999.999.999"));
+    }
 
     #endregion
 
