@@ -1,5 +1,6 @@
 using System;
 using System.ComponentModel;
+using System.Linq;
 using System.Drawing;
 using System.Windows.Forms;
 using Newtonsoft.Json;
@@ -136,7 +137,11 @@ public class PretensionInfoForm : Form
             sendId = new Guid(StringTable.BudgetTemplateId());
         }
         DocumentResult document = DocumentService.FindDocuments(this.objectTypeId, sendId);
-        // Assumes the lookup returns at least one document; an empty Items list throws here.
+        // An empty Items list opens nothing.
+        if (!document.Items.Any())
+        {
+            return;
+        }
         this.eventsForms.Open(sendId, document.Items[0].Id, this.sendIdType, this, this.documentId);
     }
 
