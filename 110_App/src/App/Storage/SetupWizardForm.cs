@@ -355,6 +355,7 @@ namespace App.Storage
                 case Priority.Level2:
                     {
                         mCryptoProcessor = null;
+                        AbortButton.Enabled = true;
                         Close();
                         break;
                     }
