@@ -808,14 +808,14 @@ namespace GARTARO.Data.CS.CreditorMeeting
                     List<AssemblyParticipant> list = new List<AssemblyParticipant>();
                     // This overload computes no sums or shares and writes the passport with its
                     // issue details.
-                    foreach (CommCreditorMember cMember in commCreditorMembers)
+                    foreach (CommCreditorMember cMember in commCreditorMembers ?? new CommCreditorMember[0])
                     {
                         if (cMember.IsRegistred)
                         {
                             AddMemberToList(ManProcId, cMember, list);
                         }
                     }
-                    foreach (CreditorMember cMember in commCreditorList)
+                    foreach (CreditorMember cMember in commCreditorList ?? new CreditorMember[0])
                     {
                         if (cMember.IsRegistred)
                         {
@@ -1041,7 +1041,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
             {
                 try
                 {
-                    if (cMember.CanVote == true)
+                    if (cMember.CanVote == true && cMember.ClaimSum != null)
                     {
                         if (cMember.ClaimSum.NotDeposit.HasValue)
                         {
@@ -1068,7 +1068,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                         // Обработка участия в собрании кредиторов кредитора с совместным требованием - выдача доверенности одному из СК
                         if (cMember.IsRegistred == true
-                            && ressult != 0
+                            && (cMember.ClaimSum.NotDeposit ?? 0) + (cMember.ClaimSum.Deposit ?? 0) != 0
                             && cMember.JointClaimId == null)
                         {
                             if (cMember.Id.HasValue == true)
