@@ -601,11 +601,9 @@ namespace OBVEVO.Model.Assembly
                     CommCreditorMember[] commCredMembers = _meeting.CommCreditorMembers;
                     CreditorMember[] credWithoutVoteMembers = _meeting.Members?.CommCreditorsWithoutVote;
                     List<AssemblyParticipant> listAssemblyParticipants = new List<AssemblyParticipant>();
-                    // Committee members and creditors without a committee vote both throw when
-                    // their array is null; the exception is wrapped below.
-                    foreach (CommCreditorMember member in commCredMembers)
+                    foreach (CommCreditorMember member in commCredMembers ?? new CommCreditorMember[0])
                         if (member.IsRegistred) _addCommAssemblyParticipant(ManProcId, member, listAssemblyParticipants);
-                    foreach (CreditorMember member in credWithoutVoteMembers)
+                    foreach (CreditorMember member in credWithoutVoteMembers ?? new CreditorMember[0])
                         if (member.IsRegistred) _addCommAssemblyParticipant(ManProcId, member, listAssemblyParticipants);
                     listAssemblyParticipants = _incrementNumberAssemblyParticipants(listAssemblyParticipants);
                     return listAssemblyParticipants;
@@ -750,10 +748,8 @@ namespace OBVEVO.Model.Assembly
             {
                 try
                 {
-                    if (creditor.CanVote)
+                    if (creditor.CanVote && creditor.ClaimSum != null)
                     {
-                        // This branch reads ClaimSum without a null check, so a voting creditor
-                        // with no claim sum throws. The exception is wrapped below.
                         if (creditor.ClaimSum.NotDeposit.HasValue)
                         {
                             decimal notDepositSum = creditor.ClaimSum.NotDeposit.Value;
@@ -772,11 +768,9 @@ namespace OBVEVO.Model.Assembly
                             // part, not into the present total.
                             if (creditor.IsRegistred) resultSum += depositSum;
                         }
-                        // resultSum is the running sum across all creditors processed so far, so
-                        // after any earlier registered creditor with a claim this test no longer
-                        // filters on the current creditor. Creditors in a joint claim are skipped
-                        // here; their registry claims are added in the group loop below.
-                        if (creditor.IsRegistred && resultSum != 0 && creditor.JointClaimId == null &&
+                        // Creditors in a joint claim are skipped here; their registry claims are
+                        // added in the group loop below.
+                        if (creditor.IsRegistred && (creditor.ClaimSum.NotDeposit ?? 0) + (creditor.ClaimSum.Deposit ?? 0) != 0 && creditor.JointClaimId == null &&
                             creditor.Id != null)
                         {
                             var creditorRegistryTree = BO.CreditorRegistryBO.GetRegistryByContactId(manProcId, (Guid)creditor.Id, 3, 4);
