@@ -774,7 +774,7 @@ namespace App.Payments
                 CreditorMember creditor = creditors[index];
                 try
                 {
-                    if (creditor.CanVote)
+                    if (creditor.CanVote && creditor.ClaimSum != null)
                     {
                         if (creditor.ClaimSum.NotDeposit.HasValue)
                         {
@@ -794,11 +794,7 @@ namespace App.Payments
                             }
                         }
 
-                        // registeredSum is the running total across all creditors, not this
-                        // creditor's own sum. So after the first contributing creditor, every
-                        // later registered creditor passes the non-zero check, even one whose own
-                        // sums were both null.
-                        if (creditor.IsRegistred && registeredSum != decimal.Zero
+                        if (creditor.IsRegistred && (creditor.ClaimSum.NotDeposit ?? 0) + (creditor.ClaimSum.Deposit ?? 0) != decimal.Zero
                                           && creditor.JointClaimId == null)
                         {
                             if (creditor.Id != null)
