@@ -582,7 +582,7 @@ namespace Reports2
             {
                 try
                 {
-                    if (!member.CanVote)
+                    if (!member.CanVote || member.ClaimSum == null)
                         continue;
                     if (member.ClaimSum.NotDeposit != null)
                     {
@@ -603,11 +603,9 @@ namespace Reports2
                             registeredSum += sum;
                         }
                     }
-                    // Registry shares are added only for a registered creditor with no joint
-                    // claim, and only once registeredSum is already non-zero. A first creditor
-                    // whose claim parts are both null or zero therefore adds no shares, even if
-                    // registered.
-                    if (!member.IsRegistred || registeredSum == 0 || member.JointClaimId != null)
+                    // Registry shares are added only for a registered creditor with a claim and no
+                    // joint claim.
+                    if (!member.IsRegistred || (member.ClaimSum.NotDeposit ?? 0) + (member.ClaimSum.Deposit ?? 0) == 0 || member.JointClaimId != null)
                         continue;
                     if (member.Id != null)
                     {
