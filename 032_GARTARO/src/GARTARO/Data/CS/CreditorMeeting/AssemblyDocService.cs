@@ -1483,7 +1483,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                             output.Append(" голосов</td>");
                         }
                         output.Append(string.Format("<td width='50%' valign='top'>(<b>{0}</b> % {1}).</td></tr>",
-                            Util.FormatCurrency(Decimal.Parse(item.КоличествоГолосов, CultureInfo.InvariantCulture) / typeOfCalc * 100),
+                            Util.FormatCurrency(typeOfCalc == 0 ? 0m : Decimal.Parse(item.КоличествоГолосов, CultureInfo.InvariantCulture) / typeOfCalc * 100),
                             typeOfCalcStr));
                     }
                     if (item.ЗначениеОтвета == "no")
@@ -1507,7 +1507,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                             output.Append(" голосов</td>");
                         }
                         output.Append(string.Format("<td width='50%' valign='top'>(<b>{0}</b> % {1}).</td></tr>",
-                            Util.FormatCurrency(Decimal.Parse(item.КоличествоГолосов, CultureInfo.InvariantCulture) / typeOfCalc * 100),
+                            Util.FormatCurrency(typeOfCalc == 0 ? 0m : Decimal.Parse(item.КоличествоГолосов, CultureInfo.InvariantCulture) / typeOfCalc * 100),
                             typeOfCalcStr));
                     }
                     if (item.ЗначениеОтвета == "absent")
@@ -1529,7 +1529,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                             output.Append(" голосов</td>");
                         }
                         output.Append(string.Format("<td width='50%' valign='top'>(<b>{0}</b> % {1}).</td></tr></table>",
-                            Util.FormatCurrency(Decimal.Parse(item.КоличествоГолосов, CultureInfo.InvariantCulture) / typeOfCalc * 100),
+                            Util.FormatCurrency(typeOfCalc == 0 ? 0m : Decimal.Parse(item.КоличествоГолосов, CultureInfo.InvariantCulture) / typeOfCalc * 100),
                             typeOfCalcStr));
                     }
                 }
@@ -1607,7 +1607,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                     // The cell opened in the format above is closed before "</tr>".
                     output.Append(string.Format("(<b>{0} %</b> {1})</td>",
-                                Util.FormatCurrency(Decimal.Parse(item.КоличествоГолосов, CultureInfo.InvariantCulture) / typeOfCalc * 100),
+                                Util.FormatCurrency(typeOfCalc == 0 ? 0m : Decimal.Parse(item.КоличествоГолосов, CultureInfo.InvariantCulture) / typeOfCalc * 100),
                                 typeOfCalcStr));
                     output.Append("</tr>");
 
