@@ -20,9 +20,8 @@ namespace GARTARO.Data.CS.BuildingDeveloper
             var claim = new ExtractFundPremiseData();
             if (!claimRow.Isbuilding_premise_infoNull())
             {
-                // Deserialising replaces the default object; a JSON literal null would leave claim
-                // null and the next line would throw.
-                claim = JsonConvert.DeserializeObject<ExtractFundPremiseData>(claimRow.building_premise_info);
+                // Deserialising replaces the default object; a JSON literal null keeps the default.
+                claim = JsonConvert.DeserializeObject<ExtractFundPremiseData>(claimRow.building_premise_info) ?? new ExtractFundPremiseData();
             }
             // Sums are always shown in roubles, so the premise data carries the same unit.
             claim.CurrencyUnit = currencyUnit;
