@@ -49,4 +49,14 @@ public class ConsoleTests
             File.Delete(file);
         }
     }
+
+    // The documents the console stores compressed (DocumentGenerator) are read back through
+    // ZipHelper.Decompress (DocumentExporter): every byte comes back, the closing tag too.
+    [Fact]
+    public void CompressedDocumentComesBackWhole()
+    {
+        var html = System.Text.Encoding.UTF8.GetBytes("<html><body>Отчет</body></html>");
+
+        Assert.Equal(html, AmaCore.ZipHelper.Decompress(AmaCore.ZipHelper.Compress(html)));
+    }
 }
