@@ -50,4 +50,39 @@ public class ExtractFundTests : IClassFixture<SchemaDatabase>
             }
         }
     }
+
+    [Fact]
+    public void A_claim_whose_premise_data_holds_null_is_extracted_with_the_default_premise_data()
+    {
+        Guid manproc = Guid.NewGuid(), deptor = Guid.NewGuid(), manager = Guid.NewGuid(), creditor = Guid.NewGuid(),
+            registry = Guid.NewGuid(), claim = Guid.NewGuid();
+        _db.Insert("Deptor", ("deptor_id", deptor), ("name", "ООО Застройщик"));
+        _db.Insert("Manager", ("manager_id", manager), ("lastname", "Иванов"), ("firstname", "Иван"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manproc), ("deptor_id", deptor), ("manager_id", manager),
+            ("procedure_id", DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)));
+        _db.Insert("Contact", ("contact_id", creditor), ("lastname", "Петров"), ("type_id", new Guid("00000003-0000-0000-0000-000000000000")),
+            ("post_index", "170000"), ("country", "Россия"), ("region1", "Тверская обл."), ("city", "Тверь"), ("a_address", "ул. Садовая, 2"),
+            ("post_index2", ""), ("country2", ""), ("region2", ""), ("city2", ""), ("a_address2", ""));
+        _db.Insert("CreditorRegistry", ("registry_id", registry), ("contact_id", creditor), ("name", ""), ("manproc_id", manproc),
+            ("queue", (short)100), ("part", (short)0), ("creditor_no", 1), ("date_in", new DateTime(2024, 1, 10)));
+        _db.Insert("CreditorClaim", ("claim_id", claim), ("root_id", claim), ("registry_id", registry),
+            ("building_premise_info", "null"), ("building_sum", 500000m), ("building_rest", 500000m), ("claim", "Договор № 4"),
+            ("date_in", new DateTime(2024, 2, 1)), ("include", true));
+        using (var conn = _db.Open())
+        {
+            DB.g_Connection = conn;
+            try
+            {
+                var extract = new ExtractFundController(creditor, manproc, false).GetItemsDataForDocument().Single();
+
+                var entry = Assert.Single(extract.BuildingClaims);
+                Assert.Equal("Требование о передаче жилого помещения", entry.Kind);
+                Assert.Equal("руб.", entry.PremiseData.CurrencyUnit);
+            }
+            finally
+            {
+                DB.g_Connection = null;
+            }
+        }
+    }
 }
