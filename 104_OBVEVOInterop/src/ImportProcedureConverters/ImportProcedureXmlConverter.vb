@@ -136,7 +136,7 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
                     ElseIf reader.NodeType = XmlNodeType.Text Then
                         ' Only element, end-element and text nodes are copied. Comments, CDATA and
                         ' processing instructions are dropped.
-                        nodeStack.Peek().InnerText = reader.Value
+                        nodeStack.Peek().AppendChild(xmlDoc.CreateTextNode(reader.Value))
                     End If
                 Loop
 
