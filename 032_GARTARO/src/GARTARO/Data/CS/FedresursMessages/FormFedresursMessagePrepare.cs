@@ -668,8 +668,8 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
     private BackgroundWorker _backgroundWorker;
 
     /// <summary>
-    /// A new worker is made per request and the field is overwritten, so only the latest request's
-    /// worker is unhooked on completion.
+    /// A new worker is made per request and the field is overwritten; each worker is unhooked on its
+    /// own completion.
     /// </summary>
     private void ShowWebFormAndSendExternalScript(BwFormArgs args)
     {
@@ -826,9 +826,13 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
             _log.ErrorFormat("Ошибка при заверешнии открытия форм для редактирования данных: {0}", ex);
         }
 
-        _backgroundWorker.DoWork -= _backgroundWorker_DoWork;
-        _backgroundWorker.RunWorkerCompleted -= _backgroundWorker_RunWorkerCompleted;
-        _backgroundWorker = null;
+        var worker = (BackgroundWorker)sender;
+        worker.DoWork -= _backgroundWorker_DoWork;
+        worker.RunWorkerCompleted -= _backgroundWorker_RunWorkerCompleted;
+        if (ReferenceEquals(_backgroundWorker, worker))
+        {
+            _backgroundWorker = null;
+        }
     }
 
     private void FormFedresursMessagePrepare_Load(object sender, EventArgs e)
