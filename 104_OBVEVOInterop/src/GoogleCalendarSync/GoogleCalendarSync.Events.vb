@@ -73,6 +73,7 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
                             gEvent = ApplyGoogleEvent(app, gEvent)
                         Catch ex As GoogleCalendarAPI.GoogleCalendarAPIException
                             logger.Error("Ошибка при обновлении события в Google календаре", ex)
+                            linked.Remove(gEvent.iCalUID)
                             Continue For
                         End Try
                         loadedEvents(i) = gEvent
