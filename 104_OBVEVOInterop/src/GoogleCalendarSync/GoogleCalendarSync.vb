@@ -532,7 +532,7 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
                         Dim debtor As DeptorDS.DeptorRow = _deptors.Deptor.FirstOrDefault(Function(debtd) debtd.deptor_id = manProc.deptor_id)
 
                         app.ManProcID = manID.Value
-                        app.DebtorID = debtor.deptor_id
+                        If debtor IsNot Nothing Then app.DebtorID = debtor.deptor_id
                     End If
                 End If
             End If
@@ -664,7 +664,7 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
 
                     ' Separators left at the ends by empty parts are trimmed, but inner ones are
                     ' not. For example, ", X, " becomes "X", while "A, , 1" stays as it is.
-                    Dim procName As String = $"{debtName}, {proc.shortname}, {verdictNumber}".Trim(" "c, ","c)
+                    Dim procName As String = $"{debtName}, {If(proc Is Nothing, String.Empty, proc.shortname)}, {verdictNumber}".Trim(" "c, ","c)
 
                     prop.ProcedureName = procName
                 End If
