@@ -68,6 +68,7 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI.Auth
             server.DoWork += server_DoWork;
             server.RunWorkerCompleted += server_RunWorkerCompleted;
             server.ProgressChanged += server_ProgressChanged;
+            ServerIsWorking = true;
             server.RunWorkerAsync(serverAddress);
         }
 
@@ -249,7 +250,14 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI.Auth
                 }
                 catch (Exception ex)
                 {
-                    ProceedBadRequest(context, ex.Message);
+                    try
+                    {
+                        ProceedBadRequest(context, ex.Message);
+                    }
+                    catch (Exception writeEx)
+                    {
+                        log.Error("Ошибка во время привязки Google календаря.", writeEx);
+                    }
                     ReportProgressMessage(server, ex.Message);
                 }
                 finally
