@@ -47,6 +47,11 @@ namespace App.Bridge
         /// overwritten or deleted.
         /// </summary>
         private HashSet<string> _failedDestinationFiles = new HashSet<string>();
+        /// <summary>
+        /// Set when a restore in CommitChanges fails, so Dispose keeps the temporary folder with the
+        /// backups.
+        /// </summary>
+        private bool _restoreFailed;
 
         public SpouseDocumentStore(string docPath, Spouse spouse)
         {
@@ -375,6 +380,7 @@ namespace App.Bridge
                         {
                             _logger.ErrorFormat("Не удалось удалить файл по пути {0}: {1}", fileName, e.Message);
                             allFilesMoved = false;
+                            _restoreFailed = true;
                         }
                     }
                 }
@@ -561,7 +567,7 @@ namespace App.Bridge
             {
                 try
                 {
-                    if (Directory.Exists(_tempDir))
+                    if (!_restoreFailed && Directory.Exists(_tempDir))
                     {
                         Directory.Delete(_tempDir, true);
                         // The shared base folder is deleted only when it is empty, so backup
