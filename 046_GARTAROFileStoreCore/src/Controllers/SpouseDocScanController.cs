@@ -81,6 +81,12 @@ namespace GARTARO.FileStore.Core.Controllers
         private HashSet<string> _failedToBackupFiles = new HashSet<string>();
 
         /// <summary>
+        /// Set when a restore in CancelChanges fails, so Dispose keeps the temp folder with the
+        /// backups.
+        /// </summary>
+        private bool _restoreFailed;
+
+        /// <summary>
         /// Путь до временного хранилища
         /// </summary>
         private string _tempFolder;
@@ -481,6 +487,7 @@ namespace GARTARO.FileStore.Core.Controllers
                             // A failed restore keeps the temp folder, so the backup of that scan
                             // is not lost.
                             isCopied = false;
+                            _restoreFailed = true;
                         }
                     }
                 }
@@ -706,8 +713,9 @@ namespace GARTARO.FileStore.Core.Controllers
                 try
                 {
                     // Runs whether or not the changes were saved or cancelled, so after disposal
-                    // CancelChanges can no longer restore anything.
-                    if (Directory.Exists(_tempFolder))
+                    // CancelChanges can no longer restore anything. A folder kept by a failed
+                    // restore stays.
+                    if (!_restoreFailed && Directory.Exists(_tempFolder))
                     {
                         // временная папка со всеми документами по супругу
                         Directory.Delete(_tempFolder, true);
