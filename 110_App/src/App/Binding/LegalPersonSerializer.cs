@@ -161,7 +161,7 @@ namespace App.Binding
                     }
                     else if (StringTable.ContactFaxElement() == pReader.Name)
                     {
-                        if (pReader.Read() && pReader.NodeType == System.Xml.XmlNodeType.Text)
+                        if (!pReader.IsEmptyElement && pReader.Read() && pReader.NodeType == System.Xml.XmlNodeType.Text)
                         {
                             ((IOrganization)pObject).Alias().Fax(pReader.Value);
                         }
