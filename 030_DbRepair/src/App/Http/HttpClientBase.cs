@@ -390,6 +390,7 @@ namespace App.Http
       catch (WebException ex)
       {
         statusCode = ex.Response is HttpWebResponse response ? response.StatusCode : default(HttpStatusCode);
+        ex.Response?.Close();
         throw this.LogException((Exception) new HttpClientBase.ApiRequestException(StringTable.CachedString20(), httpRequest.RequestUri.OriginalString, statusCode, StringTable.CachedString21(), (Exception) ex));
       }
       return str;
