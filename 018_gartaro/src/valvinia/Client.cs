@@ -562,6 +562,8 @@ namespace gartaro.valvinia
                 // When there is no HTTP response at all, such as a connection failure, the status
                 // is 0.
                 status = (null == hr) ? default(HttpStatusCode) : hr.StatusCode;
+                if (null != ex.Response)
+                    ex.Response.Close();
                 // The response body is not read in this path and is logged as an empty string.
                 throw logged(new HttpResponseException("can not read response", request.RequestUri.OriginalString, status, "", ex));
             }
