@@ -38,9 +38,9 @@ namespace OBVEVO.Common.CS.Reports.Gartaro
 				if (context is CGridContext && row != null)
 				{
 					CGridContext gridContext = context as CGridContext;
-					// The grid's DataSource must be a DataTable. row.Index is used as the table
-					// row index, which assumes both keep the same order.
-					System.Data.DataRowCollection dataRows = ((System.Data.DataTable)gridContext.grid.DataSource).Rows;
+					// The table row is the one the grid row shows, so sorting or grouping the grid
+					// does not change it.
+					System.Data.DataRow dataRow = row.SourceObject is System.Data.DataRowView ? ((System.Data.DataRowView)row.SourceObject).Row : row.SourceObject as System.Data.DataRow;
 
 					for (int i = 0; i < gridContext.visColumns.Count; i++)
 					{
@@ -57,8 +57,8 @@ namespace OBVEVO.Common.CS.Reports.Gartaro
 							// column. It stays empty if that column is missing.
 							if (cell.FieldName == "_mail_no")
 							{
-								if (dataRows[row.Index].Table.Columns.Contains("mail_number"))
-									data = dataRows[row.Index]["mail_number"].ToString();
+								if (dataRow != null && dataRow.Table.Columns.Contains("mail_number"))
+									data = dataRow["mail_number"].ToString();
 							}
 							else
 							{
