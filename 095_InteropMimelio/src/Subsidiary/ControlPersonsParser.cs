@@ -147,10 +147,9 @@ namespace Interop.Mimelio.Subsidiary
 
             foreach (var person1 in persons)
             {
-                // Only the first person with the same INN is compared. Two null INNs count as
-                // equal, so persons without an INN are compared by full name with the first of
-                // them.
-                var existsPerson = distinctPersons.FirstOrDefault(person2 => person1.Inn == person2.Inn);
+                // A kept person with the same INN and the same full name. Two null INNs count as
+                // equal.
+                var existsPerson = distinctPersons.FirstOrDefault(person2 => person1.Inn == person2.Inn && MimelioControlPerson.EqualByFullname(person1, person2));
 
                 // Same INN with a different full name is kept as a separate entry; only a match on
                 // both INN and full name is dropped.
