@@ -164,11 +164,14 @@ namespace App.ClaimQueries
             petition.Attorney = details.Division;
             petition.Division = details.District;
             petition.Status = StringTable.PetitionStatusText;
-            // Food is read without a null check. A header whose Food element is missing throws
-            // NullReferenceException here.
-            petition.Amount = details.Food.Number;
-            petition.Reason = details.Food.Date;
-            petition.Notes = details.Food.Time;
+            // Food is optional. A header whose Food element is missing leaves these three fields
+            // unset.
+            if (details.Food != null)
+            {
+                petition.Amount = details.Food.Number;
+                petition.Reason = details.Food.Date;
+                petition.Notes = details.Food.Time;
+            }
         }
 
         /// <summary>
