@@ -54,7 +54,7 @@ namespace App.Clients {
             if (String.IsNullOrEmpty(val)) {
                 return null;
             }
-            if ((val.Length != length1) && (length2 != 0) && (val.Length != length2)) {
+            if ((val.Length != length1) && ((length2 == 0) || (val.Length != length2))) {
                 throw new Exception(String.Format(StringTable.dSV(), val));
             }
             for (Int32 i = 0; i < val.Length; i++) {
