@@ -61,17 +61,17 @@ namespace App.Clients
                 string query = string.Format(StringTable.PathQueryFormat(), base.ApiPath);
                 StringBuilder body = new StringBuilder();
 
-                // The body is form text built from the format strings, and the values go in as
-                // they are. The parameters are appended in this order, with the client version
+                // The body is form text built from the format strings, and the values go in
+                // form-encoded. The parameters are appended in this order, with the client version
                 // last.
-                body.AppendFormat(StringTable.FirstParamFormat(), firstParam);
-                body.AppendFormat(StringTable.SecondParamFormat(), secondParam);
-                body.AppendFormat(StringTable.ThirdParamFormat(), thirdParam);
+                body.AppendFormat(StringTable.FirstParamFormat(), WebUtility.UrlEncode(firstParam));
+                body.AppendFormat(StringTable.SecondParamFormat(), WebUtility.UrlEncode(secondParam));
+                body.AppendFormat(StringTable.ThirdParamFormat(), WebUtility.UrlEncode(thirdParam));
                 // Nested objects travel as serialized JSON inside one form field.
-                body.AppendFormat(StringTable.CompanyParamFormat(), JsonConvert.SerializeObject(company));
-                body.AppendFormat(StringTable.PersonParamFormat(), JsonConvert.SerializeObject(person));
-                body.AppendFormat(StringTable.SixthParamFormat(), sixthParam);
-                body.AppendFormat(StringTable.SeventhParamFormat(), seventhParam);
+                body.AppendFormat(StringTable.CompanyParamFormat(), WebUtility.UrlEncode(JsonConvert.SerializeObject(company)));
+                body.AppendFormat(StringTable.PersonParamFormat(), WebUtility.UrlEncode(JsonConvert.SerializeObject(person)));
+                body.AppendFormat(StringTable.SixthParamFormat(), WebUtility.UrlEncode(sixthParam));
+                body.AppendFormat(StringTable.SeventhParamFormat(), WebUtility.UrlEncode(seventhParam));
 
                 body.AppendFormat(StringTable.VersionParamFormat(), this.ClientVersion);
 
@@ -102,7 +102,7 @@ namespace App.Clients
                 string query = string.Format(StringTable.PathQueryFormat(), base.ApiPath);
                 StringBuilder body = new StringBuilder();
 
-                body.AppendFormat(StringTable.CompanyParamFormat(), JsonConvert.SerializeObject(company));
+                body.AppendFormat(StringTable.CompanyParamFormat(), WebUtility.UrlEncode(JsonConvert.SerializeObject(company)));
                 body.AppendFormat(StringTable.VersionParamFormat(), this.ClientVersion);
 
                 return this.UploadText(url, query, body.ToString());
@@ -130,7 +130,7 @@ namespace App.Clients
                 string query = string.Format(StringTable.PathAndIdQueryFormat(), base.ApiPath, id);
                 StringBuilder body = new StringBuilder();
 
-                body.AppendFormat(StringTable.CompanyParamFormat(), JsonConvert.SerializeObject(company));
+                body.AppendFormat(StringTable.CompanyParamFormat(), WebUtility.UrlEncode(JsonConvert.SerializeObject(company)));
                 body.AppendFormat(StringTable.VersionParamFormat(), this.ClientVersion);
 
                 return this.UploadText(url, query, body.ToString());
