@@ -30,21 +30,21 @@ namespace App.Clients {
             String банкнбкДополнительно) {
             StringBuilder сообщениеОРезультатахПроверки = new StringBuilder();
             сообщениеОРезультатахПроверки.Append(baseUrl)
-                .Append(StringTable.dsE()).Append(банкнбкНомерОГРН);
+                .Append(StringTable.dsE()).Append(Uri.EscapeDataString(банкнбкНомерОГРН ?? String.Empty));
             if (!string.IsNullOrEmpty(банкнбкНомерИН)) {
-                сообщениеОРезультатахПроверки.Append(StringTable.dse()).Append(банкнбкНомерИН);
+                сообщениеОРезультатахПроверки.Append(StringTable.dse()).Append(Uri.EscapeDataString(банкнбкНомерИН));
             }
             if (!string.IsNullOrEmpty(банкнбкОтчествоИОтветственного)) {
-                сообщениеОРезультатахПроверки.Append(StringTable.dsF()).Append(банкнбкОтчествоИОтветственного);
+                сообщениеОРезультатахПроверки.Append(StringTable.dsF()).Append(Uri.EscapeDataString(банкнбкОтчествоИОтветственного));
             }
             if (!string.IsNullOrEmpty(банкнбкИмяИОтветственного)) {
-                сообщениеОРезультатахПроверки.Append(StringTable.dsf()).Append(банкнбкИмяИОтветственного);
+                сообщениеОРезультатахПроверки.Append(StringTable.dsf()).Append(Uri.EscapeDataString(банкнбкИмяИОтветственного));
             }
             if (!string.IsNullOrEmpty(банкнбкФамилияИОтветственного)) {
-                сообщениеОРезультатахПроверки.Append(StringTable.dsG()).Append(банкнбкФамилияИОтветственного);
+                сообщениеОРезультатахПроверки.Append(StringTable.dsG()).Append(Uri.EscapeDataString(банкнбкФамилияИОтветственного));
             }
             if (!string.IsNullOrEmpty(банкнбкДополнительно)) {
-                сообщениеОРезультатахПроверки.Append(StringTable.dsg()).Append(банкнбкДополнительно);
+                сообщениеОРезультатахПроверки.Append(StringTable.dsg()).Append(Uri.EscapeDataString(банкнбкДополнительно));
             }
 
             String request = сообщениеОРезультатахПроверки.ToString();
