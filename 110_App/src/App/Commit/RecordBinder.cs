@@ -50,7 +50,7 @@ namespace App.Commit
 
 		public void Name(string value)
 		{
-			row.Code = value;
+			row.Title = value;
 		}
 
 		public double GetAmount()
