@@ -28,7 +28,7 @@ namespace App.Controls
             // before it.
             foreach (IDateSink replacer in replacers)
             {
-                replacer.Replace(ref text);
+                result |= replacer.Replace(ref text);
             }
             return result;
         }
