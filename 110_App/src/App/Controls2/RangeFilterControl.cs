@@ -117,7 +117,7 @@ public class RangeFilterControl : UserControl, IStatement, IConfigurable
         modeComboBox.Name = StringTable.ComboBoxName();
         modeComboBox.Size = new System.Drawing.Size(226, 21);
         modeComboBox.TabIndex = 1;
-        modeComboBox.TabIndexChanged += ModeComboBox_TabIndexChanged;
+        modeComboBox.SelectedIndexChanged += ModeComboBox_TabIndexChanged;
         modeComboBox.SelectedIndexChanged += ModeComboBox_SelectedIndexChanged;
         firstIcon.Location = new System.Drawing.Point(344, 12);
         firstIcon.Name = StringTable.FirstIconName();
