@@ -196,13 +196,14 @@ namespace App.Core {
                     lock (SyncLock) {
                         if (reconciliations != null) { return reconciliations; }
                         using (IDbConnection connection = DbConnectionUtils.GetAndOpenConnectionByConfig()) {
-                            reconciliations = new ItemGroup();
+                            ItemGroup loadedGroup = new ItemGroup();
                             // Loads every row from the repository and keeps only those passing
                             // BelongsToRecord, so the query cost does not shrink with the record.
                             List<ItemGroup.AssetCategoryRow> rows = BalanceRepository.LoadAll(connection).A.Where(BelongsToRecord).ToList();
                             // CopyToDataTable throws on an empty sequence, so the merge is skipped
                             // when no row matches.
-                            if (rows.Count > 0) { reconciliations.A.Merge(rows.CopyToDataTable()); }
+                            if (rows.Count > 0) { loadedGroup.A.Merge(rows.CopyToDataTable()); }
+                            reconciliations = loadedGroup;
                         }
                     }
                 }
@@ -261,10 +262,11 @@ namespace App.Core {
                             // Built in three steps on one connection: base rows, then further
                             // tables filled into the same set, then ledger rows merged in. Later
                             // lookups see the union of all three.
-                            statements = AmountQueries.LoadByIdFiltered(this.RecordId, false, connection);
-                            DataSetLoader2.LoadDataSetOnConnection(this.RecordId, statements, connection);
+                            CreditorRegistryDataSet loadedSet = AmountQueries.LoadByIdFiltered(this.RecordId, false, connection);
+                            DataSetLoader2.LoadDataSetOnConnection(this.RecordId, loadedSet, connection);
                             CreditorRegistryDataSet ledger = LedgerRepository.LoadByGuidOnConnection(this.RecordId, connection);
-                            statements.Merge(ledger);
+                            loadedSet.Merge(ledger);
+                            statements = loadedSet;
                         }
                     }
                 }
@@ -451,11 +453,12 @@ namespace App.Core {
         public IEnumerable<ItemGroup.AssetCategoryRow> GetFlaggedReconciliations() { return this.Reconciliations.A.Where(row => row.f); }
 
         /// <summary>
-        /// Looks up the cache first without locking, then again under the lock, since another
-        /// thread may have loaded the id in between.
+        /// Looks up the cache first under a short lock, then again under the lock before loading,
+        /// since another thread may have loaded the id in between.
         /// </summary>
         public BankContactCollection.ContactRow FindSchedule(Guid id) {
-            BankContactCollection.ContactRow result = this.Schedules.A.FirstOrDefault(row => row.A == id);
+            BankContactCollection.ContactRow result;
+            lock (SyncLock) { result = this.Schedules.A.FirstOrDefault(row => row.A == id); }
             if (result == null) {
                 lock (SyncLock) {
                     result = this.Schedules.A.FirstOrDefault(row => row.A == id);
@@ -493,7 +496,8 @@ namespace App.Core {
         }
 
         public DataSync.ReportDataSet.ReportItemRow FindInvoiceLine(Guid id) {
-            DataSync.ReportDataSet.ReportItemRow result = this.Invoices.A.FirstOrDefault(row => row.a == id);
+            DataSync.ReportDataSet.ReportItemRow result;
+            lock (SyncLock) { result = this.Invoices.A.FirstOrDefault(row => row.a == id); }
             if (result == null) {
                 lock (SyncLock) {
                     result = this.Invoices.A.FirstOrDefault(row => row.a == id);
