@@ -640,12 +640,12 @@ namespace App.Core
                     }
                     else
                     {
-                        noAttachments = !attachments.Any();
+                        noAttachments = attachments.Any();
                     }
                 }
             }
             flag = noAttachments;
-            // An empty attachment array passes. A non-empty array or a null link raises the issue.
+            // A non-empty attachment array passes. An empty array or a null link raises the issue.
             if (flag.GetValueOrDefault())
             {
                 return null;
