@@ -592,13 +592,13 @@ namespace App.Core
                     }
                     else
                     {
-                        noAttachments = !attachments.Any();
+                        noAttachments = attachments.Any();
                     }
                 }
             }
             flag = noAttachments;
-            // Passes on an empty attachment array. Null links give false and raise the issue, so
-            // only a non-empty or null-linked batch reaches the message.
+            // Passes on a non-empty attachment array. Null links give false and raise the issue, so
+            // only an empty or null-linked batch reaches the message.
             if (flag.GetValueOrDefault())
             {
                 return null;
