@@ -796,9 +796,9 @@ namespace App.Core
             }
             Type type = source.GetType();
             // The first check has to be the simple and enumerable test. A string-keyed dictionary
-            // is itself IEnumerable, so it returns null here before the dictionary branch below is
-            // ever reached.
-            if (IsSimpleType(type) || typeof(global::System.Collections.IEnumerable).IsAssignableFrom(type))
+            // is itself IEnumerable, so it is excluded here and reaches the dictionary branch
+            // below.
+            if (IsSimpleType(type) || (typeof(global::System.Collections.IEnumerable).IsAssignableFrom(type) && !(source is IDictionary<string, object>)))
             {
                 return null;
             }
