@@ -56,16 +56,14 @@ namespace App.Core2
         public static object FindValueByDescription(Type enumType, string description)
         {
             FieldInfo[] fields = enumType.GetFields();
-            int position = 0;
             foreach (FieldInfo field in fields) {
                 System.ComponentModel.DescriptionAttribute[] attributes = (System.ComponentModel.DescriptionAttribute[])
                     field.GetCustomAttributes(typeof(System.ComponentModel.DescriptionAttribute), false);
                 if ((attributes.Length != 0) && (attributes[0].Description == description)) {
-                    // position - 1 skips the value__ field at the front of GetFields, which relies
-                    // on the fields listed in the order of Enum.GetValues.
-                    return System.Enum.GetValues(enumType).GetValue(position - 1);
+                    // Reads the value from the matching static field itself, so declaration
+                    // order does not matter.
+                    return field.GetValue(null);
                 }
-                position++;
             }
             // Returns boxed int -1, not an enum value, when no description matches.
             return -1;
