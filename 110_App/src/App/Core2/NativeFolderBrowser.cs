@@ -459,7 +459,7 @@ namespace App.Core2
                 // --------------------------------------------------------------------------------
                 //  Create a New Folder button
                 // --------------------------------------------------------------------------------
-                newFolderButtonHandle = NativeMethods.CreateWindowEx(0x50010000u, StringTable.ButtonClassName(), StringTable.NewFolderCaption(), 4u, margin,
+                newFolderButtonHandle = NativeMethods.CreateWindowEx(0u, StringTable.ButtonClassName(), StringTable.NewFolderCaption(), 0x50010000u, margin,
                                        okButtonRectangle.Top, 105, okButtonRectangle.Height(), hwnd, new System.IntPtr(14150), Process.GetCurrentProcess().Handle, System.IntPtr.Zero);
             }
 
