@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Text;
 using AmaCore;
@@ -94,9 +95,9 @@ namespace App.CreditorDemands
             caseRecord.DebtorInn = procedure.Должник.ИНН;
             caseRecord.DebtorOgrn = procedure.Должник.ОГРН;
             caseRecord.DebtorSnils = procedure.Должник.СНИЛС;
-            // Only the first court case number is used. A procedure with no case numbers throws
-            // here.
-            caseRecord.CaseNumber = procedure.Номера_судебных_дел[0];
+            // Only the first court case number is used. A procedure with no case numbers gets an
+            // empty case number.
+            caseRecord.CaseNumber = procedure.Номера_судебных_дел?.FirstOrDefault() ?? string.Empty;
             caseRecord.TypeId = ResolveProcedureType(procedure.Тип_процедуры);
             caseRecord.Address = procedure.Должник.Адрес;
             caseRecord.IsArchived = false;
