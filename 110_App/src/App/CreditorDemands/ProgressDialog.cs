@@ -224,12 +224,31 @@ public class ProgressDialog : Form
     }
 
     /// <summary>
-    /// Shows the stopwatch time in label3; it reads current directly, so it depends on the timer
-    /// being disposed before current is cleared.
+    /// Shows the stopwatch time in label3; it works on a copy of current, skips the tick once the
+    /// dialog is gone and routes the label update onto the UI thread.
     /// </summary>
     private static void OnTimerElapsed(object sender, System.EventArgs e)
     {
-        ProgressDialog.current.label3.Text = ProgressDialog.stopwatch.Elapsed.ToString(StringTable.CachedString929());
+        ProgressDialog vОкно = ProgressDialog.current;
+        if (vОкно == null || vОкно.IsDisposed)
+            return;
+        string vВремя = ProgressDialog.stopwatch.Elapsed.ToString(StringTable.CachedString929());
+        try
+        {
+            vОкно.BeginInvoke(new MethodInvoker(() =>
+            {
+                if (!vОкно.IsDisposed)
+                    vОкно.label3.Text = vВремя;
+            }));
+        }
+        catch (ObjectDisposedException exc)
+        {
+            ProgressDialog.Logger.Debug(exc);
+        }
+        catch (InvalidOperationException exc)
+        {
+            ProgressDialog.Logger.Debug(exc);
+        }
     }
 
     public static ProgressDialog SetOkEnabled(bool vЗакр = true)
