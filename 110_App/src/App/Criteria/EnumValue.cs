@@ -76,12 +76,12 @@ namespace App.Criteria
         }
 
         /// <summary>
-        /// The copy always uses Equal, whatever operator this instance holds.
+        /// The copy uses the same operator as this instance.
         /// </summary>
         public override object Clone()
         {
             EnumValue copy = new EnumValue(this.owner, base.IsEnabled());
-            copy.SetSentinel(CompareOperator.Equal);
+            copy.SetSentinel(this.StateText());
             copy.SetIndex(this.IsEnabled());
             return copy;
         }
@@ -129,9 +129,9 @@ namespace App.Criteria
 
         protected EnumValue(SerializationInfo info, StreamingContext context) : base(info, context)
         {
-            // On load the operator is always reset to Equal instead of reading the stored one.
+            // On load the stored operator is read back.
             this.owner = (EnumParameter) info.GetValue(StringTable.ParameterKey(), typeof(EnumParameter));
-            this.sentinel = CompareOperator.Equal;
+            this.sentinel = (CompareOperator) info.GetValue(StringTable.OperatorKey(), typeof(CompareOperator));
             // The index is read as a 16-bit value although it is written as int, so reading
             // assumes it fits that type.
             this.index = info.GetInt16(StringTable.IndexKey());
