@@ -126,9 +126,8 @@ namespace App.Criteria
                             }
                         }
                     }
-                    // Overwritten on each pass, so only the last claim's amount counts, while
-                    // repayments add up over all claims.
-                    creditorClaimSum = (creditorRowFirst.StatusCode == PrincipalStatus) ? claimRow.PrincipalSum : claimRow.ClaimAmount;
+                    // Claim amounts and repayments both add up over all claims.
+                    creditorClaimSum += (creditorRowFirst.StatusCode == PrincipalStatus) ? claimRow.PrincipalSum : claimRow.ClaimAmount;
                     claimSum += claimRow.RepaidSum;
 
                     // Runs only for claims that pass the checks on the first row; a break stops
