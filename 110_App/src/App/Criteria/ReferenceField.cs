@@ -79,9 +79,9 @@ public class ReferenceField : global::App.Builders.GuidField, global::App.Core2.
 
         {
 
-            // The stored value is cast to TableDefinition, so the reference must be a
-            // TableDefinition or deserialization throws an InvalidCastException.
-            reference = (global::App.Schema.TableDefinition)info.GetValue(global::App.Resources.StringTable.ReferenceKey(), typeof(global::App.Schema.TableDefinition));
+            // The stored value is read back as the TableReference that
+            // GetObjectData wrote under the same key.
+            reference = (global::App.Core2.TableReference)info.GetValue(global::App.Resources.StringTable.ReferenceKey(), typeof(global::App.Core2.TableReference));
 
         }
 
