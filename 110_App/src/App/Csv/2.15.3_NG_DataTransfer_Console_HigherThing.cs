@@ -425,6 +425,8 @@ namespace App.Csv {
                 return;            
             }
             
+            this.OnStarted();
+            
             // The loop visits indices 1 through Width()-2. For example, Width() 5 gives indices 1,
             // 2 and 3; a Width() of 2 or less adds nothing.
             double last = checked((columns.Width() - 1d));
@@ -448,6 +450,7 @@ namespace App.Csv {
             
             // The completion line is logged only when the loop runs to the end without cancel.
             log.Info((StringTable.dNv() + sheetName));
+            this.OnFinished();
         }
         
         protected virtual void AddRecord(IMetadata record) {            
