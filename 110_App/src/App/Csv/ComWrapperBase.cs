@@ -225,8 +225,8 @@ public class ComWrapperBase : ISessionInfo, IDisposable, IValueConverter2
 
     ~ComWrapperBase()
     {
-	// Release(isDisposed) runs only when Dispose has already happened; an undisposed wrapper
+	// Release(!isDisposed) runs only when Dispose has not happened yet; a disposed wrapper
 	// releases nothing here.
-	Release(isDisposed);
+	Release(!isDisposed);
     }
 }
