@@ -121,8 +121,9 @@ namespace App.Data
 			try
 			{
 				SelectCommand.Transaction = myTran;
-				// Adds parameters on each call to a shared command, so the command gains
-				// parameters every time it is reused.
+				// Clears and re-adds the parameters on each call, since the command is shared
+				// and reused.
+				SelectCommand.Parameters.Clear();
 				DbAdapterHelper.AddValueParameter(SelectCommand, StringTable.CachedString746(), kArbitraID);
 				DbAdapterHelper.AddValueParameter(SelectCommand, StringTable.vf(), kArbitraCaseIdID);
 				var myArbitral_Count = Conversions.ToLong(SelectCommand.ExecuteScalar());
@@ -155,8 +156,8 @@ namespace App.Data
 					{
 						DataAdapter.DeleteCommand.Transaction = transaction;
 					}
-					// Adds parameters to the shared DeleteCommand on every call, so repeated calls
-					// pile up parameters.
+					// Clears and re-adds the parameters of the shared DeleteCommand on every call.
+					DataAdapter.DeleteCommand.Parameters.Clear();
 					DbAdapterHelper.AddValueParameter(DataAdapter.DeleteCommand, StringTable.CachedString746(), RecordHelper.ToDbValue(ArbitralManagerId));
 					DbAdapterHelper.AddValueParameter(DataAdapter.DeleteCommand, StringTable.vf(), RecordHelper.ToDbValue(ArbitraID));
 					DataAdapter.DeleteCommand.ExecuteNonQuery();
