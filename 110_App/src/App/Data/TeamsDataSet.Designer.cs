@@ -98,8 +98,8 @@ namespace App.Data {
             global::App.Data4.DbAdapterHelper.AddSizedParameter(baseUpdate, StringTable.acy(), System.Data.DbType.String, 12, StringTable.LocalText702());
             global::App.Data4.DbAdapterHelper.AddSizedParameter(baseUpdate, StringTable.Dql(), System.Data.DbType.String, 255, StringTable.aPC());
             global::App.Data4.DbAdapterHelper.AddSizedParameter(baseUpdate, StringTable.DqM(), System.Data.DbType.String, 50, StringTable.aPc());
-            global::App.Data4.DbAdapterHelper.AddSizedParameter(baseUpdate, StringTable.Dqm(), System.Data.DbType.Date, 0, StringTable.aPD());
-            global::App.Data4.DbAdapterHelper.AddSizedParameter(baseUpdate, StringTable.DqN(), System.Data.DbType.Date, 0, StringTable.aPd());
+            global::App.Data4.DbAdapterHelper.AddSizedParameter(baseUpdate, StringTable.Dqm(), System.Data.DbType.DateTime, 0, StringTable.aPD());
+            global::App.Data4.DbAdapterHelper.AddSizedParameter(baseUpdate, StringTable.DqN(), System.Data.DbType.DateTime, 0, StringTable.aPd());
             global::App.Data4.DbAdapterHelper.AddSizedParameter(baseUpdate, StringTable.Dqn(), System.Data.DbType.Int64, 0, StringTable.DqO());
             global::App.Data4.DbAdapterHelper.AddSizedParameter(baseUpdate, StringTable.Dqo(), System.Data.DbType.DateTime, 0, StringTable.aPE());
             global::App.Data4.DbAdapterHelper.AddSizedParameter(baseUpdate, StringTable.DqP(), System.Data.DbType.String, 255, StringTable.aPe());
