@@ -617,6 +617,7 @@ namespace AppointmentSync
                 adapter.DataAdapter.InsertCommand.Transaction = adapter.Transaction;
                 adapter.DataAdapter.UpdateCommand.Transaction = adapter.Transaction;
                 adapter.DataAdapter.DeleteCommand.Transaction = adapter.Transaction;
+                DbAdapterHelper.AddSizedParameter(adapter.DataAdapter.DeleteCommand, StringTable.AccountIdParameter(), DbType.Guid, 0, StringTable.AccountIdColumn());
                 // GetChanges returns null when no row is in that state. Skipping the call avoids
                 // passing a null table to UpdateTable.
                 if (dataSet.Accounts.GetChanges(DataRowState.Added) != null)
