@@ -221,6 +221,7 @@ namespace AppointmentSync
 					adapter.DataAdapter.InsertCommand.Transaction = adapter.Transaction;
 					adapter.DataAdapter.UpdateCommand.Transaction = adapter.Transaction;
 					adapter.DataAdapter.DeleteCommand.Transaction = adapter.Transaction;
+					DbAdapterHelper.AddSizedParameter(adapter.DataAdapter.DeleteCommand, StringTable.abp(), DbType.Guid, 0, StringTable.Procedure2IdColumn());
 					adapter.DataAdapter.Update(changes);
 					adapter.Transaction.Commit();
 				}
