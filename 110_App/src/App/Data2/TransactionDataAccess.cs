@@ -791,11 +791,10 @@ namespace App.Data2
             }
             else
             {
-                // This branch appends the same condition as the branch for shown outcomes with
-                // unaccepted outcomes hidden. Only the parentheses differ.
-                filter.Append(" and ((a.operationtype <> :OUTCOMING) or a.outcomeisconfirmed <> 0");
+                // This branch excludes every outcome row (type 2), whether confirmed or not.
+                filter.Append(" and ((a.operationtype <> :OUTCOMING)");
                 DbAdapterHelper.AddParameter(command, "OUTCOMING", 2, System.Data.DbType.Int32);
-                filter.Append(" or (a.outcomevseedocumenttype > 0))");
+                filter.Append(")");
                 // This is the same guard against a duplicate PRIMARYPAYMENTTYPE parameter, for the
                 // branch where outcomes are hidden.
                 if (command.Parameters.IndexOf("PRIMARYPAYMENTTYPE") == -1)
@@ -835,7 +834,7 @@ namespace App.Data2
                 // a parameter name, since a dash is not allowed in one. Each debtor gets its own
                 // parameter, so the names differ as long as the ids differ.
                 string parameterName =
-                    String.Format(" ((dt.debtorid = :{0}) or (dt.persentrepreneurid = :{0}) or (a.assigneddebtorid = :{0})) ", debtorId).Replace("-", "_");
+                    String.Format("{0}", debtorId).Replace("-", "_");
                 debtorFilter.AppendFormat(" (dt.debtorid = :{0}) or (dt.persentrepreneurid = :{0}) or (a.assigneddebtorid = :{0}) ", parameterName);
                 DbAdapterHelper.AddParameter(command, parameterName, debtorId, System.Data.DbType.Guid);
             }
