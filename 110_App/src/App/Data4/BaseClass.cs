@@ -5,6 +5,7 @@ using System.Data.Odbc;
 using System.Data.OleDb;
 using System.Data.SqlClient;
 using System.Runtime.InteropServices;
+using System.Text.RegularExpressions;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using Npgsql;
@@ -402,7 +403,7 @@ namespace App.Data4
 
             // Each list element must be a SqlParameter; any other type throws an invalid cast.
             foreach (SqlParameter chProcSQLParamater in pParamaterList)
-                tQueryResultsStr = tQueryResultsStr.Replace(chProcSQLParamater.ParameterName.ToString(), StringTable.mv());
+                tQueryResultsStr = Regex.Replace(tQueryResultsStr, Regex.Escape(chProcSQLParamater.ParameterName.ToString()) + @"(?!\w)", m => StringTable.mv());
 
             return tQueryResultsStr;
         }
