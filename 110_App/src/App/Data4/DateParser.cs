@@ -11,7 +11,7 @@ namespace App.Data4
 		/// </summary>
 		public static DateTime ParseWmiDate(string value)
 		{
-			return DateTime.ParseExact(value.Substring(0, 14), StringTable.aVY(), null);
+			return DateTime.ParseExact(value.Substring(0, 14), StringTable.aVY(), System.Globalization.CultureInfo.InvariantCulture);
 		}
 	}
 }
