@@ -337,11 +337,16 @@ namespace App.Data4
         public void Save()
         {
             // Writes whatever ToString returns. If serialisation failed, that is an empty string,
-            // and it is encrypted over the existing file.
+            // and the existing file is left untouched.
+            string xml = this.ToString();
+            if (string.IsNullOrEmpty(xml))
+            {
+                return;
+            }
             StreamWriter streamWriter = File.CreateText(InfoStore.GetAppDataInfoPath());
             J encryptor = new J(PhaseCode.Phase4);
             encryptor.A(Encoding.UTF8.GetBytes(StringTable.aVj()));
-            streamWriter.Write(Convert.ToBase64String(encryptor.A(Encoding.UTF8.GetBytes(this.ToString()), Encoding.UTF8.GetBytes(StringTable.aVK()))));
+            streamWriter.Write(Convert.ToBase64String(encryptor.A(Encoding.UTF8.GetBytes(xml), Encoding.UTF8.GetBytes(StringTable.aVK()))));
             streamWriter.Flush();
             streamWriter.Close();
         }
