@@ -11,7 +11,7 @@ namespace App.Data4
 	public class PartyDetails
 	{
 		/// <summary>
-		/// A non-PartyDetails argument throws InvalidCastException instead of returning false.
+		/// A non-PartyDetails argument returns false.
 		/// </summary>
 		public override bool Equals(object aa)
 		{
@@ -26,7 +26,7 @@ namespace App.Data4
 			}
 			else
 			{
-				flag = this.IsSameAs((PartyDetails)aa);
+				flag = aa is PartyDetails && this.IsSameAs((PartyDetails)aa);
 			}
 			return flag;
 		}
