@@ -94,7 +94,9 @@ namespace App.Data5
         public void SetDataItem(T0 pattern)
         {
             // Each search gets a fresh token source, so ClearDataSet cancels only the latest
-            // search; the earlier source is replaced without being disposed.
+            // search; the earlier search is cancelled and its source disposed before replacement.
+            cancellation.Cancel();
+            cancellation.Dispose();
             cancellation = new CancellationTokenSource();
             var token = cancellation.Token;
 
