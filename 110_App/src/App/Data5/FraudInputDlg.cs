@@ -108,13 +108,12 @@ namespace App.Data5
         private object[] FillRow(int i, InternalDataSet.RecordRow item)
         {
             // Column order here must match the grid columns: number, date, sum, description. A
-            // null Reference shows an empty description, but Category is still what gets shown
-            // otherwise.
+            // null Category shows an empty description, otherwise Category is shown.
             return new object[] {
                 i,
                 item.ExpiryDate.ToShortDateString(),
                 item.Price,
-                item.IsReferenceNull() ? String.Empty : item.Category
+                item.IsCategoryNull() ? String.Empty : item.Category
             };
         }
 
