@@ -288,12 +288,12 @@ namespace App.Data5 {
 
 		/// <summary>
 		/// Gives part as a percentage of total, e.g. part 63 of total 630 gives 10. A part of 0 or
-		/// less gives the placeholder. A total of 0 makes a double division give infinity rather
+		/// less, or a total of 0, gives the placeholder. A double division by 0 gives infinity rather
 		/// than throw, so the catch does not cover that case.
 		/// </summary>
 		private static string FormatPercent(double total, double part) {
 			try {
-				if(part > 0) {
+				if(part > 0 && total != 0) {
 					double percent = part / total * 100;
 					return percent.ToString(global::App.Resources.StringTable.sq());
 				} else {
