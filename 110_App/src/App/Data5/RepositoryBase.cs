@@ -86,11 +86,12 @@ namespace App.Data5
 
         protected void ExecuteInTransaction(IDbTransaction transaction, T0 rec, List<Action<T0, IDbCommand>> actions, string methodName)
         {
+            var ownsTransaction = transaction == null;
             try
             {
                 // Without a caller transaction one is opened here, and it is then committed or
-                // rolled back here too. A transaction passed in is also committed here, so callers
-                // cannot group several calls in one.
+                // rolled back here too. A transaction passed in is left to the caller to commit or
+                // roll back, so callers can group several calls in one.
                 if (transaction == null)
                 {
                     transaction = connection.BeginTransaction();
@@ -106,11 +107,14 @@ namespace App.Data5
                         dbCommand.ExecuteNonQuery();
                     }
                 });
-                transaction.Commit();
+                if (ownsTransaction)
+                {
+                    transaction.Commit();
+                }
             }
             catch (Exception innerEx)
             {
-                if (transaction != null)
+                if (ownsTransaction && transaction != null)
                 {
                     transaction.Rollback();
                 }
@@ -122,6 +126,7 @@ namespace App.Data5
 
         protected void ExecuteKeyInTransaction(IDbTransaction transaction, Guid id, List<Action<Guid, IDbCommand>> actions, string methodName)
         {
+            var ownsTransaction = transaction == null;
             try
             {
                 if (transaction == null)
@@ -137,11 +142,14 @@ namespace App.Data5
                         dbCommand.ExecuteNonQuery();
                     }
                 });
-                transaction.Commit();
+                if (ownsTransaction)
+                {
+                    transaction.Commit();
+                }
             }
             catch (Exception innerEx)
             {
-                if (transaction != null)
+                if (ownsTransaction && transaction != null)
                 {
                     transaction.Rollback();
                 }
@@ -195,19 +203,26 @@ namespace App.Data5
             }
             foreach (var keyValuePair in parameters)
             {
-                // Only bool, string and Guid values become parameters; null and every other type
-                // are skipped without an error.
+                // Bool, string and Guid values get an explicit type; null becomes DBNull and every
+                // other type is left for the provider to infer.
                 if (keyValuePair.Value is bool)
                 {
                     command.Parameters.Add(CreateParameter(command, keyValuePair.Key, DbType.Boolean, keyValuePair.Value));
                 }
-                if (keyValuePair.Value is string)
+                else if (keyValuePair.Value is string)
                 {
                     command.Parameters.Add(CreateParameter(command, keyValuePair.Key, DbType.String, keyValuePair.Value));
                 }
-                if (keyValuePair.Value is Guid)
+                else if (keyValuePair.Value is Guid)
                 {
                     command.Parameters.Add(CreateParameter(command, keyValuePair.Key, DbType.Guid, keyValuePair.Value));
+                }
+                else
+                {
+                    var dbDataParameter = command.CreateParameter();
+                    dbDataParameter.ParameterName = keyValuePair.Key;
+                    dbDataParameter.Value = keyValuePair.Value ?? DBNull.Value;
+                    command.Parameters.Add(dbDataParameter);
                 }
             }
         }
