@@ -44,7 +44,7 @@ public class SearchableCollection<TDataType> : INotifyPropertyChanged
         set
         {
             _filterList = value;
-            this.__OnPropertyChanged("_list");
+            this.__OnPropertyChanged("Items");
         }
     }
 
