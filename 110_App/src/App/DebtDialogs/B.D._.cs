@@ -597,7 +597,7 @@ namespace App.DebtDialogs
                 {
                     WebBrowserExtensions.InvokeScriptFormatted(aait, StringTable.CIg(), StringTable.nz() + operationId.ToString() + StringTable.nz());
                 }
-            });
+            }, TaskScheduler.FromCurrentSynchronizationContext());
 
             // Returns at once, before the save finishes. The page matches the later success or
             // error call by this id.
