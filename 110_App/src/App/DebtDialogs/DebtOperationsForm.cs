@@ -133,7 +133,7 @@ public class DebtOperationsForm : BrowserFormBase, IFormClient
         double paymentSumm = 0;
         foreach (var payment in payments.Transactions)
         {
-            paymentSumm += Convert.ToDouble(payment.Fee);
+            paymentSumm += payment.IsFeeNull() ? 0 : Convert.ToDouble(payment.Fee);
         }
         // The count check is always true, so a reminder row appears whenever a positive amount due
         // exceeds what is paid. Example: 1000 due, 400 paid, 600 left.
