@@ -426,11 +426,14 @@ namespace App.DebtDialogs
                 if(response != StringTable.ao() && response != null)
                 {
                     Dictionary<string, object> amounts = serializer.Deserialize<Dictionary<string, object>>(response);
-                    // Unlike GetJobId, the keys are not checked here, so a reply without an amount
-                    // key throws.
-                    FirstAmount = Convert.ToDouble(amounts[StringTable.Exe()].ToString().Replace(StringTable.BJ(), StringTable.Pf()));
-                    SecondAmount = Convert.ToDouble(amounts[StringTable.ExF()].ToString().Replace(StringTable.BJ(), StringTable.Pf()));
-                    ThirdAmount = Convert.ToDouble(amounts[StringTable.Exf()].ToString().Replace(StringTable.BJ(), StringTable.Pf()));
+                    // As in GetJobId, the keys are checked here, so a missing or null amount
+                    // stays 0.
+                    if(amounts.ContainsKey(StringTable.Exe()) && amounts[StringTable.Exe()] != null)
+                        FirstAmount = Convert.ToDouble(amounts[StringTable.Exe()].ToString().Replace(StringTable.BJ(), StringTable.Pf()));
+                    if(amounts.ContainsKey(StringTable.ExF()) && amounts[StringTable.ExF()] != null)
+                        SecondAmount = Convert.ToDouble(amounts[StringTable.ExF()].ToString().Replace(StringTable.BJ(), StringTable.Pf()));
+                    if(amounts.ContainsKey(StringTable.Exf()) && amounts[StringTable.Exf()] != null)
+                        ThirdAmount = Convert.ToDouble(amounts[StringTable.Exf()].ToString().Replace(StringTable.BJ(), StringTable.Pf()));
                     if(amounts.ContainsKey(StringTable.ExG()) && amounts[StringTable.ExG()] != null)
                     {
                         ArrayList items = (ArrayList)amounts[StringTable.ExG()];
@@ -440,9 +443,9 @@ namespace App.DebtDialogs
                             if(item.ContainsKey(StringTable.cs()))
                                 paymentInfo += item[StringTable.cs()];
 
-                            // Unlike GetJobId, an empty or null date is not skipped here, so
-                            // DateTime.Parse can throw.
-                            if(item.ContainsKey(StringTable.bly()))
+                            // As in GetJobId, an empty or null date is skipped here, because
+                            // DateTime.Parse would throw on it.
+                            if(item.ContainsKey(StringTable.bly()) && item[StringTable.bly()] != null && item[StringTable.bly()] + string.Empty != string.Empty)
                                 paymentInfo += StringTable.Vi() + DateTime.Parse(item[StringTable.bly()].ToString()).ToShortDateString();
                             if(item.ContainsKey(StringTable.Wd()))
                                 personNames += item[StringTable.Wd()];
