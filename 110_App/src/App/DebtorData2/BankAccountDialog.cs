@@ -384,13 +384,13 @@ namespace App.DebtorData2
             _bankAccount = JsonConvert.DeserializeObject<BankAccountDetails>(bankAccountJson);
             // When an existing account's purpose changes, BankAccountExists may refuse and show a
             // message. Nothing is saved in that case.
-            if (GetCurrentAccount() != null && GetCurrentAccount().BankAccountPurpose != _bankAccount.BankAccountPurpose && !BankAccountExists())
+            if (GetCurrentAccount() != null && !string.IsNullOrEmpty(_bankAccount.DebtorBankAccountId) && GetCurrentAccount().BankAccountPurpose != _bankAccount.BankAccountPurpose && !BankAccountExists())
             {
                 return;
             }
             if (CanSaveBankAccount(_bankAccount))
             {
-                if (GetCurrentAccount() == null)
+                if (GetCurrentAccount() == null || (!string.IsNullOrEmpty(GetCurrentAccount().DebtorBankAccountId) && string.IsNullOrEmpty(_bankAccount.DebtorBankAccountId)))
                 {
                     SetCurrentAccount(new DebtorBankAccount());
                 }
@@ -402,8 +402,8 @@ namespace App.DebtorData2
                 // Runs before the save, while a new account still has no row in _accounts, so
                 // IsInEditingMode holds for it.
                 ApplyPurposeBlock();
-                CreateDebtorBankAccount(GetCurrentAccount());
                 NotifyMortgageStatus();
+                CreateDebtorBankAccount(GetCurrentAccount());
 
                 // Setting DialogResult on a modal form closes it. The form stays open only when
                 // both _saveAndShowDetails and activateDetailsTab are true.
