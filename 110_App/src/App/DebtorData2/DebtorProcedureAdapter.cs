@@ -77,7 +77,7 @@ namespace App.DebtorData2
                     DbAdapterHelper.AddParameter(adapter.SelectCommand, EjP(), startDt.Value, DbType.Date);
                     DbAdapterHelper.AddParameter(adapter.SelectCommand, Ejp(), startDt.Value, DbType.Date);
                     DbAdapterHelper.AddParameter(adapter.SelectCommand, aQG(), startDt.Value, DbType.Date);
-                    DbAdapterHelper.AddParameter(adapter.SelectCommand, abE(), endDt.Value, DbType.Date);
+                    DbAdapterHelper.AddParameter(adapter.SelectCommand, abE(), endDt ?? DateTime.MaxValue.Date, DbType.Date);
                     if (arbitrManagerId.HasValue)
                     {
                         DbAdapterHelper.AddParameter(adapter.SelectCommand, CachedString746(), arbitrManagerId.Value, DbType.Guid);
@@ -150,7 +150,7 @@ namespace App.DebtorData2
                     DbAdapterHelper.AddParameter(selectCommand, EjP(), startDt.Value, DbType.Date);
                     DbAdapterHelper.AddParameter(selectCommand, Ejp(), startDt.Value, DbType.Date);
                     DbAdapterHelper.AddParameter(selectCommand, aQG(), startDt.Value, DbType.Date);
-                    DbAdapterHelper.AddParameter(selectCommand, abE(), endDt.Value, DbType.Date);
+                    DbAdapterHelper.AddParameter(selectCommand, abE(), endDt ?? DateTime.MaxValue.Date, DbType.Date);
                     if (arbitrManagerId.HasValue)
                     {
                         DbAdapterHelper.AddParameter(selectCommand, CachedString746(), arbitrManagerId.Value, DbType.Guid);
