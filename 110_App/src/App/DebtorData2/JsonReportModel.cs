@@ -41,7 +41,7 @@ namespace App.DebtorData2
         public string Notes;
 
         /// <summary>
-        /// The dataset is new and empty, so reading row 0 here depends on the dataset containing a
+        /// The dataset is new and may be empty, so row 0 is read only when the dataset contains a
         /// row.
         /// </summary>
         public JsonReportModel()
@@ -49,7 +49,10 @@ namespace App.DebtorData2
             logger = LogManager.GetLogger(typeof(JsonReportModel));
             serializer = new System.Web.Script.Serialization.JavaScriptSerializer();
             procedure = new ManagerProcedureDataSet();
-            LoadValues(procedure.A[0].TextValue17);
+            if (procedure.A.Rows.Count > 0)
+            {
+                LoadValues(procedure.A[0].TextValue17);
+            }
         }
 
         public JsonReportModel(Guid id)
@@ -534,13 +537,13 @@ namespace App.DebtorData2
         {
             HttpWebRequest request = (HttpWebRequest)WebRequest.Create(url);
             request.Method = StringTable.aK();
-            // ContentLength counts characters and the body is encoded as ASCII, one byte per
-            // character. Non-ASCII characters become '?', so the length still matches.
-            request.ContentLength = body.Length;
+            // ContentLength counts the bytes of the body encoded as UTF-8, so it matches what is
+            // written below.
+            request.ContentLength = Encoding.UTF8.GetByteCount(body);
             request.ContentType = StringTable.Z();
             using (Stream stream = request.GetRequestStream())
             {
-                byte[] bytes = new ASCIIEncoding().GetBytes(body);
+                byte[] bytes = Encoding.UTF8.GetBytes(body);
                 stream.Write(bytes, 0, bytes.Length);
                 stream.Flush();
                 stream.Close();
