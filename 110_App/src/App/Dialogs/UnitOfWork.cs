@@ -76,6 +76,18 @@ namespace App.Dialogs
 			}
 			catch (Exception ex)
 			{
+				try
+				{
+					if (this.transaction != null && this.transaction.Connection != null)
+					{
+						this.transaction.Rollback();
+					}
+				}
+				catch (Exception rollbackEx)
+				{
+					log.Error( rollbackEx.Message, rollbackEx );
+				}
+				this.transaction = null;
 				MessageDisplay.ShowExceptionMessage( ex, null );
 			}
 		}
