@@ -65,16 +65,16 @@ namespace App.Dialogs2 {
             var причиныНернакопления = string.Empty;
             // Docked on its own returns only its paragraph, with no list of reasons.
             if (причина == ViewFlags.Docked)
-                return string.Format(Базовый_текст, Текст_Б);
+                return string.Format(Базовый_текст, Ходатайство_об_освобождении_финансового_управляющего_от_исполнения_возложенных_на_него_обязанностей);
             // For Docked plus Highlighted and nothing else, the Docked paragraph comes first, then
             // a blank line, then the request paragraph.
             if (причина == (ViewFlags.Docked | ViewFlags.Highlighted))
             {
-                причиныНернакопления = string.Format(Базовый_текст, Текст_Б);
+                причиныНернакопления = string.Format(Базовый_текст, Ходатайство_об_освобождении_финансового_управляющего_от_исполнения_возложенных_на_него_обязанностей);
                 return причиныНернакопления + Environment.NewLine + Environment.NewLine + причиныТекст;
             }
             if (причина.HasFlag(ViewFlags.Docked))
-                причиныНернакопления = string.Format(Базовый_текст, Текст_Б);
+                причиныНернакопления = string.Format(Базовый_текст, Ходатайство_об_освобождении_финансового_управляющего_от_исполнения_возложенных_на_него_обязанностей);
             // The order of the list is the order of the checks in Получить_перечень_причин, not
             // the numeric order of the flags.
             var перечислениеПричин = Получить_перечень_причин(причина);
