@@ -132,9 +132,9 @@ namespace App.Dialogs2
             }
             if (!string.IsNullOrEmpty(lastResult.Key) && lastResult.Value.Any())
             {
-                // Matching the prefix in either direction reuses the last result both when the
-                // user types more and when the user deletes characters.
-                if (filter.StartsWith(lastResult.Key, StringComparison.InvariantCultureIgnoreCase) || lastResult.Key.StartsWith(filter, StringComparison.InvariantCultureIgnoreCase))
+                // The last result is reused only when the user types more, so the new filter
+                // extends the previous one.
+                if (filter.StartsWith(lastResult.Key, StringComparison.InvariantCultureIgnoreCase))
                 {
                     var exceptFirstResults = lastResult.Value;
                     var searchSubdivText = filter!.ToLower().Trim();
@@ -142,9 +142,9 @@ namespace App.Dialogs2
                     if (exceptFirstResults.Any())
                     {
                         // The first match's Code is used as the city key. If every match shares
-                        // that code, the search restarts scoped to it.
+                        // that code, the search restarts scoped to it, unless it is already scoped to it.
                         newCityName = exceptFirstResults.First().Code;
-                        if (exceptFirstResults.All(e => e.Code == newCityName))
+                        if (newCityName != cityName && exceptFirstResults.All(e => e.Code == newCityName))
                         {
                             return Search(filter, newCityName);
                         }
