@@ -90,10 +90,10 @@ namespace App.DocumentScanning {
 
             this.labelProjectGroupValue.Text = this.projectGroupUserRole.ProjectGroup.Title;
             this.labelActiveRole.Text = this.projectGroupUserRole.Role.Title;
-            // Preselects the first role sharing the current role's access level, not its id; if
-            // none qualifies, no role is selected.
+            // Preselects the role whose id matches the current role; if none qualifies, no role
+            // is selected.
             for (int i = 0; i < this.comboBoxRoles.Items.Count; i++) {
-                if (((Role)this.comboBoxRoles.Items[i]).AccessLevel == this.projectGroupUserRole.Role.AccessLevel) {
+                if (((Role)this.comboBoxRoles.Items[i]).Id == this.projectGroupUserRole.Role.Id) {
                     this.comboBoxRoles.SelectedIndex = i;
                     break;
                 }
