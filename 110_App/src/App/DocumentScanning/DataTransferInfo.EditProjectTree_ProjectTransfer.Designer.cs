@@ -35,7 +35,7 @@ namespace App.DocumentScanning {
                 scale = graphics.DpiX / defaultDpi;
             }
 
-            if (scale == 1f) {
+            if (scale == 1f || this.AutoScaleMode == System.Windows.Forms.AutoScaleMode.Font) {
                 return;
             }
 
