@@ -189,10 +189,10 @@ namespace App.Efrsb.CreditorReport
             else
             {
                 string currentUrl = uri.AbsoluteUri.ToLower();
-                string nextUrl = GetPageUrl(next).ToLower();
+                string nextUrl = GetPageUrl(next)?.ToLower();
                 // Substring test on lower-cased text, so a longer address that contains the next
                 // page URL also counts as arrival.
-                if (currentUrl.Contains(nextUrl) && page.Status == RegionKind.Loaded)
+                if (!string.IsNullOrEmpty(nextUrl) && currentUrl.Contains(nextUrl) && page.Status == RegionKind.Loaded)
                 {
                     page.Status = RegionKind.Completed;
                     sequence.ApplyToAll();
