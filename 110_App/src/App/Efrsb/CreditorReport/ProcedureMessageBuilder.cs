@@ -1289,7 +1289,7 @@ namespace App.Efrsb.CreditorReport
         }
         /// <summary>
         /// Creditor notice built entirely from ids stored in the procedure. The court and debtor
-        /// rows load only for non-empty ids, yet later code dereferences both without a null check.
+        /// rows load only for non-empty ids, and a missing court or debtor gives an empty result.
         /// </summary>
         public static string BuildCreditorNotice(global::CreditorRegistry.ManagerProcedureDataSet.ManagerProcedureRow procedure, string closingText, bool shortDate = false, global::OBVEVO.Domain.Efrsb.EfrsbMessageSettingsInfo settings = null)
         {
@@ -1305,6 +1305,11 @@ namespace App.Efrsb.CreditorReport
             if (procedure.B != Guid.Empty)
             {
                 debtor = global::DataAccess.DebtorRepository.LoadDebtorDefault(procedure.B).A[0];
+            }
+
+            if (debtor == null || court == null)
+            {
+                return string.Empty;
             }
 
             string debtorName = global::App.Resources.StringTable.aOe();
