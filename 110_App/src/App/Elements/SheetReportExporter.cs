@@ -9,6 +9,7 @@ using App.Appointments;
 using App.Resources;
 using log4net;
 using System.IO;
+using System.Globalization;
 using Newtonsoft.Json;
 
 namespace App.Elements
@@ -280,11 +281,11 @@ namespace App.Elements
                 columnIndex++;
 
                 // Values may arrive with a comma as the decimal mark; swapping it for a dot lets
-                // double.Parse read them, e.g. "12,5" becomes 12.5. It still parses with the
-                // current culture, so the dot has to be the culture's decimal mark for this to
-                // work.
-                double bankIndex = double.Parse(dictionary[StaticText.BankIndex].ToString().Replace(AppointmentSymbol.Comma, AppointmentSymbol.Dot));
-                double indexFinalCost = double.Parse(dictionary[StaticText.FinalCostIndex].ToString().Replace(AppointmentSymbol.Comma, AppointmentSymbol.Dot));
+                // double.Parse read them, e.g. "12,5" becomes 12.5. It parses with the
+                // invariant culture, so the dot is read as the decimal mark whatever the
+                // machine's culture.
+                double bankIndex = double.Parse(dictionary[StaticText.BankIndex].ToString().Replace(AppointmentSymbol.Comma, AppointmentSymbol.Dot), CultureInfo.InvariantCulture);
+                double indexFinalCost = double.Parse(dictionary[StaticText.FinalCostIndex].ToString().Replace(AppointmentSymbol.Comma, AppointmentSymbol.Dot), CultureInfo.InvariantCulture);
 
                 // The written difference is the bank index minus the final cost index, e.g. 120.0
                 // - 20.0 gives 100.0.
@@ -296,7 +297,7 @@ namespace App.Elements
                 SetWorksheet.Cells[rowIndex, columnIndex] = string.Format(_checkBoxStates.isBankDetailsChecked ? Settings.IndexPerson : Settings.IndexEducationalOrganization, rowIndex);
                 columnIndex++;
 
-                double totalIndex = double.Parse(dictionary[StaticText.TotalIndex].ToString().Replace(AppointmentSymbol.Comma, AppointmentSymbol.Dot));
+                double totalIndex = double.Parse(dictionary[StaticText.TotalIndex].ToString().Replace(AppointmentSymbol.Comma, AppointmentSymbol.Dot), CultureInfo.InvariantCulture);
                 SetWorksheet.Cells[rowIndex, columnIndex] = totalIndex;
                 columnIndex++;
 
