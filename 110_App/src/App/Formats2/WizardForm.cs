@@ -260,7 +260,7 @@ namespace App.Formats2
         private void AttachHandlers()
         {
             // Aborted and Completed can fire from the worker thread. UpdateStatusText marshals
-            // itself to the UI thread; RefreshStatus does not.
+            // itself to the UI thread, and so does RefreshStatus.
             scrollHost.ScrollView.Aborted += new ProgressForm.AbortedHandler(UpdateStatusText);
             scrollHost.ScrollView.Completed += new ProgressForm.CompletedHandler(RefreshStatus);
 
@@ -678,6 +678,11 @@ namespace App.Formats2
 
         protected virtual void RefreshStatus()
         {
+            if (InvokeRequired)
+            {
+                Invoke(new MethodInvoker(RefreshStatus));
+                return;
+            }
             NextButton.Enabled = true;
             if (Output.items.Count == 0)
             {
