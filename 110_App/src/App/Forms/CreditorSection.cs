@@ -48,11 +48,11 @@ public class CreditorSection : ContainerElement
 		Number.SetValue(Conversions.ToString(_snapshot.Header().Number));
 		NameAddress.SetValue(_snapshot.Header().CreditorName);
 		CaseRepository.SetValue(Conversions.ToString(_index));
-		// The combined name-address field gets the address appended only when ExtraAddress is
-		// present, though the appended text is Address.
+		// The combined name-address field gets the extra address appended only when ExtraAddress is
+		// present.
 		if (!string.IsNullOrEmpty(_snapshot.Header().ExtraAddress))
 		{
-			NameAddress.SetValue(Operators.ConcatenateObject(NameAddress.GetValue(), StringTable.LocalText487() + _snapshot.Header().Address));
+			NameAddress.SetValue(Operators.ConcatenateObject(NameAddress.GetValue(), StringTable.LocalText487() + _snapshot.Header().ExtraAddress));
 		}
 		// Children are merged in a fixed order: claim lines, then building claims, then returns,
 		// then a single totals block that is always added, even with no rows.
