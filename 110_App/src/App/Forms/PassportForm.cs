@@ -64,7 +64,7 @@ namespace App.Forms {
             Height = отказВыдачиСведений ? low_height : base_height;
         }
 
-        public PassportForm(PassportData handler) : this(handler?.Token, handler.SearchAvailable, handler.SupportIsActive) {
+        public PassportForm(PassportData handler) : this(handler?.Token, handler.SupportIsActive, handler.SearchAvailable) {
             _структура.Passport = handler.Passport;
             _confirmationRefusalOfPersonalDataProcessing = handler.IsDialogOpen;
             _agreementDate = handler.Notes;
