@@ -177,15 +177,15 @@ namespace App.Forms
                     .ToList();
                 foreach (IGrouping<Guid, CreditorRegistryDataSet.CreditorRegistryRow> group in firstGroups)
                 {
-                    // index carries on across all four group loops and is compared with Count
-                    // before it is incremented, so this flag holds only when the group count
-                    // equals the groups already processed.
+                    // index restarts at zero for each of the four group loops, so this flag
+                    // holds only for the last group of each loop.
                     AddClaimGroup(claimData, (IList<CreditorRegistryDataSet.CreditorRegistryRow>) group, ref num1, ref num2, list,
                         StringTable.FirstGroupTitle(),
-                        firstGroups.Count == index && (RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.FirstSecondary) || RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.FirstPrimary)));
+                        firstGroups.Count == checked(index + 1) && (RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.FirstSecondary) || RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.FirstPrimary)));
                     index = checked(index + 1);
                 }
 
+                index = 0;
                 List<IGrouping<Guid, CreditorRegistryDataSet.CreditorRegistryRow>> secondGroups = claims
                     .Where(row => row.IsActive && row.StatusCode == 11 && Regex.IsMatch(row.Title2, dateInsideBrackPattern, RegexOptions.IgnoreCase))
                     .GroupBy(row => row.ContactId)
@@ -194,10 +194,11 @@ namespace App.Forms
                 {
                     AddClaimGroup(claimData, (IList<CreditorRegistryDataSet.CreditorRegistryRow>) group, ref num1, ref num2, list,
                         StringTable.SecondGroupTitle(),
-                        secondGroups.Count == index && (RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.Secondary) || RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.Primary)));
+                        secondGroups.Count == checked(index + 1) && (RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.Secondary) || RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.Primary)));
                     index = checked(index + 1);
                 }
 
+                index = 0;
                 List<IGrouping<Guid, CreditorRegistryDataSet.CreditorRegistryRow>> thirdGroups = claims
                     .Where(row => row.IsActive && row.StatusCode == 11 && Regex.IsMatch(row.Title2, rosrestrColl, RegexOptions.IgnoreCase))
                     .GroupBy(row => row.ContactId)
@@ -206,10 +207,11 @@ namespace App.Forms
                 {
                     AddClaimGroup(claimData, (IList<CreditorRegistryDataSet.CreditorRegistryRow>) group, ref num1, ref num2, list,
                         StringTable.ThirdGroupTitle(),
-                        thirdGroups.Count == index && (RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.ThirdSecondary) || RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.ThirdPrimary)));
+                        thirdGroups.Count == checked(index + 1) && (RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.ThirdSecondary) || RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.ThirdPrimary)));
                     index = checked(index + 1);
                 }
 
+                index = 0;
                 List<IGrouping<Guid, CreditorRegistryDataSet.CreditorRegistryRow>> fourthGroups = claims
                     .Where(row => row.IsActive && row.StatusCode == 11 && Regex.IsMatch(row.Title2, dateOnlyFilterPattern, RegexOptions.IgnoreCase))
                     .GroupBy(row => row.ContactId)
@@ -218,7 +220,7 @@ namespace App.Forms
                 {
                     AddClaimGroup(claimData, (IList<CreditorRegistryDataSet.CreditorRegistryRow>) group, ref num1, ref num2, list,
                         StringTable.FourthGroupTitle(),
-                        fourthGroups.Count == index && (RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.FourthSecondary) || RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.FourthPrimary)));
+                        fourthGroups.Count == checked(index + 1) && (RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.FourthSecondary) || RecordHelper.IsGuidOfType(claimData.ProcedureTypeId, RecordHelper.OwnershipType2.FourthPrimary)));
                     index = checked(index + 1);
                 }
             }
