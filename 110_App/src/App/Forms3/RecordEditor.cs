@@ -118,7 +118,7 @@ namespace App.Forms3
             // list. That is why the subcategory check below must come after this loop. The chosen
             // category item is also written back into the record.
             for (int i = 0; i < cProcedureType.Items.Count; i++)
-                if (((SettingsStore)cProcedureType.Items[i]).ReadPrimaryText().EndsWith(((INamedItem)curObj).Name()))
+                if (_currencySign != string.Empty && ((SettingsStore)cProcedureType.Items[i]).ReadPrimaryText().EndsWith(_currencySign))
                 {
                     cProcedureType.SelectedIndex = i;
                     curObj.SetNotes(cProcedureType.SelectedItem);
@@ -132,7 +132,10 @@ namespace App.Forms3
             // Anything that is not a SettingsStore is treated as having no linked item in the text
             // box.
             if (!(curObj.GetPayload() is SettingsStore))
+            {
                 SelectedItemBox.Clear();
+                SelectedItemBox.Tag = null;
+            }
             else
             {
                 SelectedItemBox.Text = (curObj.GetPayload() as SettingsStore).ReadPrimaryText();
