@@ -84,8 +84,8 @@ namespace App.Grid
 		private void LoadFilters()
 		{
 			lFilters = new ArrayList();
-			// Name is inserted into the select expression as is.
-			System.Data.DataRow[] rows = lDataFilters.Select(StringTable.ItemsOfFolderFilter() + Name + StringTable.FilterEnd());
+			// Name is inserted into the select expression with its quotes doubled.
+			System.Data.DataRow[] rows = lDataFilters.Select(StringTable.ItemsOfFolderFilter() + EscapeFilterValue(Name) + StringTable.FilterEnd());
 			if(rows == null)
 			{
 				return;
@@ -115,13 +115,18 @@ namespace App.Grid
 		/// </summary>
 		public FolderItem FindItem(string name)
 		{
-			System.Data.DataRow[] rows = lDataFilters.Select(StringTable.ItemByNameFilter() + name + StringTable.ItemFolderFilterPart() + Name + StringTable.FilterEnd());
+			System.Data.DataRow[] rows = lDataFilters.Select(StringTable.ItemByNameFilter() + EscapeFilterValue(name) + StringTable.ItemFolderFilterPart() + EscapeFilterValue(Name) + StringTable.FilterEnd());
 
 			if(rows.Length != 0)
 			{
 				return new FolderItem((StoreDataSet.FolderItemRow)rows[0]);
 			}
 			return null;
+		}
+
+		private static string EscapeFilterValue(string value)
+		{
+			return value == null ? value : value.Replace("'", "''");
 		}
 	}
 }
