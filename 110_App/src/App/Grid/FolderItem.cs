@@ -19,7 +19,7 @@ namespace App.Grid
 			}
 			set
 			{
-				lFilter.SetFolder(value);
+				lFilter.SetKey(value);
 			}
 		}
 
@@ -31,7 +31,7 @@ namespace App.Grid
 			}
 			set
 			{
-				lFilter.SetText(value);
+				lFilter.SetFolder(value);
 			}
 		}
 
@@ -52,7 +52,7 @@ namespace App.Grid
 			}
 			set
 			{
-				lFilter.SetHint(value);
+				lFilter.SetText(value);
 			}
 		}
 
