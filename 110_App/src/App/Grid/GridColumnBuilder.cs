@@ -264,8 +264,8 @@ namespace App.Grid
             GridRowProxy ec = info.AddColumn(name);
             ec.Description = title;
             ec.Priority = width;
-            ec.Frozen = visible;
-            ec.Visible = readOnly;
+            ec.Frozen = readOnly;
+            ec.Visible = visible;
             // The new column's position is the column count after it was added, so positions start
             // at 1.
             ec.MinWidth = info.Columns.Count;
