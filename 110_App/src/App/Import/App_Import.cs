@@ -502,7 +502,7 @@ namespace App.Import
             bool result = true;
             stringBuilder.Append(StringTable.dHt());
             // The row is rejected when it has no instance. The message then shows only Parent.
-            if (Information.IsNothing(record) || record.GetInstance().Length == 0)
+            if (Information.IsNothing(record) || Information.IsNothing(record.GetInstance()) || record.GetInstance().Length == 0)
             {
                 stringBuilder.AppendFormat(StringTable.dHU(), record.Parent());
                 result = false;
@@ -867,6 +867,8 @@ namespace App.Import
         {
             this.importer.SetMessageLog(this.log);
             this.readerDate = this.importDate;
+            this.workerError = null;
+            this.UseSecondary = false;
             bool result;
             try
             {
@@ -874,9 +876,13 @@ namespace App.Import
                 base.ReadLastSequence();
                 ProgressDialog loadingForm = new ProgressDialog(StringTable.dhN() + title + StringTable.dhn(), this);
                 loadingForm.ShowDialog((Form)this.owner);
+                if (this.workerError != null)
+                {
+                    throw new ApplicationException(this.workerError.Message, this.workerError);
+                }
                 // Level2 is the cancel state set by PrepareForm. A cancelled read returns false,
                 // so the caller skips Finish and nothing read in this pass is inserted.
-                if (Progress.c() == Priority.Level2)
+                if (Progress.c() == Priority.Level2 || this.UseSecondary)
                 {
                     this.log.AppendLine(StringTable.dhN() + title + StringTable.dhO());
                     result = false;
@@ -984,11 +990,15 @@ namespace App.Import
                     this.importer.Import(record);
                 }
             }
+            catch (Exception ex)
+            {
+                this.workerError = ex;
+            }
             finally
             {
                 // This runs on every exit: end of data, cancel, or an exception from Open, Build
-                // or Import. ReadRows then tells a cancel (Level2) apart from a normal end by
-                // reading this state.
+                // or Import. ReadRows then tells a cancel apart from a normal end by reading
+                // UseSecondary, which PrepareForm sets when the user confirms cancelling.
                 Progress.A(Priority.Level4);
             }
         }
@@ -1022,6 +1032,8 @@ namespace App.Import
         private DateTime readerDate;
 
         private bool paused;
+
+        private Exception workerError;
 
         private RecordReaderBase reader;
 
