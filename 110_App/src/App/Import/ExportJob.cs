@@ -131,6 +131,9 @@ namespace App.Import
                 wait.Close();
                 _LOG.Info(CResources._End_OutputDescript_Log);
             }
+            catch (ThreadAbortException)
+            {
+            }
             catch (Exception e)
             {
                 Progress.Style = Priority.Level1;
