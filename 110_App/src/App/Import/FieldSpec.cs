@@ -117,7 +117,13 @@ namespace App.Import
           /// </summary>
           public void Stop()
           {
-               _stopEvent.Reset();
+               try
+               {
+                    _stopEvent.Reset();
+               }
+               catch (ObjectDisposedException)
+               {
+               }
                Progress.Style(Priority.Level2);
                Progress.IsEnabled = true;
                RollbackTransaction();
