@@ -1563,7 +1563,7 @@ namespace App.Import
 			}
 			// Transfer form 3 saves the transfer sets; every other case saves the creditor sets.
 			// The progress total counts those plus one per link.
-			if ((this._sectionType == 3L || this._sectionType == 10L) & this._formType == 3L)
+			if ((this._sectionType == 3L || this._sectionType == 10L || this._sectionType == 43L || this._sectionType == 44L) & this._formType == 3L)
 			{
 				this.Progress.Count = checked(this._secondarySets.Values.Count + this._linkedIds.Count);
 			}
@@ -1592,7 +1592,7 @@ namespace App.Import
 			bool allowed = !FeatureFlags.IsFeatureEnabled || LinkRepository.LinkExists(ChangeTracker.GetInstance().GetUserId(), procedure.IdentifierValue4);
 			AmountQueries.SynchronizeDemandItems(existingClaims, allowed);
 			this._report.AppendLine(StringTable.SavingClaims());
-			if ((this._sectionType == 3L || this._sectionType == 10L) & this._formType == 3L)
+			if ((this._sectionType == 3L || this._sectionType == 10L || this._sectionType == 43L || this._sectionType == 44L) & this._formType == 3L)
 			{
 				foreach (CreditorRegistryDataSet dataSet in this._secondarySets.Values)
 				{
@@ -1607,11 +1607,15 @@ namespace App.Import
 					catch (Exception ex)
 					{
 						// A failed save is logged and the remaining sets continue. A set without a
-						// creditor row is skipped silently, since it has no code to name.
+						// creditor row is reported by the error message, since it has no code to name.
+						Logger.Error(ex);
 						if (dataSet.Creditors.Rows.Count > 0)
 						{
 							this._report.AppendLine(string.Format(StringTable.SaveFailedFormat(), dataSet.Creditors[0].ExternalCode));
-							Logger.Error(ex);
+						}
+						else
+						{
+							this._report.AppendLine(ex.Message);
 						}
 					}
 				}
