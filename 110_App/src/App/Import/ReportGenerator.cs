@@ -294,10 +294,10 @@ namespace App.Import
 				}
 
 				// Cancel, from the button or from closing the dialog, is sent only while the
-				// worker is alive, because RequestCancel throws unless Running.
+				// worker is alive and Running, because RequestCancel throws unless Running.
 				if (result == System.Windows.Forms.DialogResult.Cancel)
 				{
-					if (worker.IsAlive)
+					if (worker.IsAlive && state == GenerationState.Running)
 						this.RequestCancel();
 				}
 			}
@@ -321,7 +321,7 @@ namespace App.Import
 
 				if (provider.GetResult() == System.Windows.Forms.DialogResult.Cancel)
 				{
-					if (worker.IsAlive)
+					if (worker.IsAlive && state == GenerationState.Running)
 						this.RequestCancel();
 				}
 			}
