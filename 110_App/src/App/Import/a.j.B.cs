@@ -85,7 +85,7 @@ namespace App.Import
             // earlier run.
             Progress.CancelRequested = false;
             Progress.Started = true;
-            Progress.Finished = true;
+            Progress.Finished = false;
             Progress.SetStep(5);
             Progress.Report(0);
             try
