@@ -420,7 +420,7 @@ public class ConnectionDialog
 			aa = CreateSource(ref ab);
 			// Each path either disposes the source itself and sets it to null, or leaves that to
 			// the finally block, so the source is disposed exactly once.
-			if (!aa.Find(ab)) {
+			if (aa == null || !aa.Find(ab)) {
 				LastTestResult = TestStatus.Failed;
 				System.Windows.Forms.MessageBox.Show(
 					"Подключение к {0} не установлено.", 
