@@ -62,7 +62,7 @@ namespace App.Import2
                     break;
                 loc1 = aa.IndexOf('/', loc0 + 1);
                 if (loc1 == -1)
-                    loc1 = aa.Length - 1;
+                    loc1 = aa.Length;
                 string loc2 = aa.Substring(loc0, loc1 - loc0);
                 char loc3 = aa[loc0 + 1];
                 // The value is the text between the first and last double quote; a segment without
