@@ -383,8 +383,8 @@ namespace App.Import2
     public class OptionSet
     {
         /// <summary>
-        /// Built by the constructor from the four toggles. CopyFrom later replaces the fields but
-        /// not this array, so Toggles can still point at the old instances.
+        /// Built by the constructor from the four toggles. CopyFrom replaces the fields and
+        /// rebuilds this array, so Toggles points at the current instances.
         /// </summary>
         private Toggle[] allToggles = null;
         [XmlIgnore]
@@ -523,11 +523,12 @@ namespace App.Import2
         public void CopyFrom(OptionSet aa)
         {
             // Throws NullReferenceException when aa or any of its toggles is null. allToggles is
-            // not updated here.
+            // rebuilt from the copied toggles.
             Primary = aa.Primary.Clone();
             Secondary = aa.Secondary.Clone();
             Tertiary = aa.Tertiary.Clone();
             Quaternary = aa.Quaternary.Clone();
+            allToggles = new Toggle[] { Primary, Secondary, Tertiary, Quaternary };
         }
     }
 
