@@ -96,11 +96,14 @@ namespace App.Import2
             }
         }
         /// <summary>
-        /// Entering the control opens the file dialog straight away.
+        /// Entering the control opens the file dialog straight away when a file format is selected.
         /// </summary>
         private void SettingsEditor_Enter(object sender, EventArgs e)
         {
-            BrowseFile();
+            if (typeof(FileFormat).IsAssignableFrom(SelectedFormat.GetType()))
+            {
+                BrowseFile();
+            }
         }
         private void btnOpenFile_Click(object sender, EventArgs e)
         {
@@ -180,7 +183,7 @@ namespace App.Import2
                 FileFormat settings = importType as FileFormat;
 
                 if (settings != null && extension == settings.Code &&
-                    ((FileFormat)cmbImportType.SelectedItem).Code != settings.Code)
+                    !(cmbImportType.SelectedItem is FileFormat && ((FileFormat)cmbImportType.SelectedItem).Code == settings.Code))
                 {
                     cmbImportType.SelectedItem = settings;
                     break;
@@ -268,7 +271,7 @@ namespace App.Import2
         /// </summary>
         public void LoadProfile(Document2 importSettings)
         {
-            _backupSettings = currentImportSettings.OutputPath;
+            _backupSettings = importSettings.OutputPath;
             _backupState = StringTable.EmptyText();
 
             ShowBrowsePanel();
