@@ -1111,11 +1111,16 @@ namespace App.Csv
         }
 
         /// <summary>
-        /// Steps run in order: create the application, reject an already open session, then check
+        /// Steps run in order: reject an already open session, create the application, then check
         /// the connection. isOpen is set only after all three pass.
         /// </summary>
         protected virtual void GetProcessedCount()
         {
+            if (isOpen)
+            {
+                log.Info(StringTable.GetString20285());
+                throw new ProcessingException(StringTable.GetString7559());
+            }
             try
             {
                 application = new ComApplication();
@@ -1128,12 +1133,7 @@ namespace App.Csv
                 throw new ProcessingException(StringTable.GetString7560());
             }
             log.Debug(StringTable.GetString20284());
-            if (isOpen)
-            {
-                log.Info(StringTable.GetString20285());
-                throw new ProcessingException(StringTable.GetString7559());
-            }
-            else if (!application.CheckConnectionState(false, false))
+            if (!application.CheckConnectionState(false, false))
             {
                 log.Info(StringTable.GetString20286());
                 // Disposed and cleared before throwing, so a later attempt creates a fresh
