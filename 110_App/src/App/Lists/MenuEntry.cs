@@ -249,9 +249,8 @@ namespace App.Lists
         public PhaseCode callState;
 
         /// <summary>
-        /// Fills each reference argument from the session values by name, then statically invokes
-        /// the script delegate's method with the argument values in order. The target is null, so
-        /// only delegates whose method is static can run.
+        /// Fills each reference argument from the session values by name, then invokes the script
+        /// delegate, with its own target, using the argument values in order.
         /// </summary>
         public object Invoke()
         {
@@ -261,7 +260,7 @@ namespace App.Lists
                     ac.Value = SessionValues.CreateSession().FindByName(ac.Name).Value;
             }
 
-            return (ScriptRegistry.CreateSession().FindByName(methodName).Value as Delegate).Method.Invoke(null, arguments.Select(aa => aa.Value).ToArray());
+            return (ScriptRegistry.CreateSession().FindByName(methodName).Value as Delegate).DynamicInvoke(arguments.Select(aa => aa.Value).ToArray());
         }
 
         public ActionRegistry() { }
