@@ -758,7 +758,7 @@ namespace App.Mail.Tracking
 			processStartInfo.LoadUserProfile = true;
 			// Standard input is redirected so RequestStop can send the stop text; standard output
 			// only gets read in silent mode.
-			processStartInfo.RedirectStandardOutput = true;
+			processStartInfo.RedirectStandardOutput = silent;
 			processStartInfo.RedirectStandardInput = true;
 			if (File.Exists(exePath))
 			{
@@ -912,10 +912,11 @@ namespace App.Mail.Tracking
 		/// </summary>
 		private void ProcessOutputQueue()
 		{
-			while (this.isCapturingOutput)
+			ConcurrentQueue<string> queue = this.outputQueue;
+			while (this.isCapturingOutput && queue != null)
 			{
 				string message = null;
-				if (this.outputQueue.TryDequeue(out message))
+				if (queue.TryDequeue(out message))
 				{
 					this.WriteLog(string.Format(StringTable.LocalText483(), message));
 				}
