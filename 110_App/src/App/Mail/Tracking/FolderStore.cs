@@ -128,6 +128,10 @@ namespace App.Mail.Tracking
 
                     recordInfo.SetActive(true);
                 }
+                else
+                {
+                    recordInfo.SetActive(false);
+                }
 
                 transaction.Commit();
                 // Cleared so that the catch below does not roll back an already committed
