@@ -82,9 +82,11 @@ namespace App.Mail.Tracking
                     DataTable added = dataSet.Representatives.GetChanges(DataRowState.Added);
                     if (added != null)
                     {
-                        // GetChanges copies the rows into a new dataset, so the original rows keep
+                        // GetChanges copies the rows into a new table, so the original rows keep
                         // their Added state after this call.
-                        _adapter.Update(added.DataSet);
+                        DataSet changes = new DataSet();
+                        changes.Tables.Add(added);
+                        _adapter.Update(changes);
                     }
                 }
             }
