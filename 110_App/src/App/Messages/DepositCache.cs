@@ -37,10 +37,15 @@ namespace App.Messages
         /// </summary>
         public ProcedureListResponse Query(ProcedureFilter parameters)
         {
-            // The first call loads lazily; this check runs outside the lock.
-            if (cache == null)
+            // The first call loads lazily; the check and the read of the list run under the lock.
+            List<ProcedureItem> currentCache;
+            lock (lockCacheObj)
             {
-                this.DownloadDataToCache();
+                if (cache == null)
+                {
+                    this.DownloadDataToCache();
+                }
+                currentCache = cache;
             }
             // Negative paging values are clamped to 0; Count 0 gives an empty page while
             // TotalCount still counts every match.
@@ -52,11 +57,11 @@ namespace App.Messages
             {
                 // This throws if any ProcedureName is null; ReadOneModel always sets it to a
                 // string.
-                filteredResult = cache.Where(i => i.ProcedureName.IndexOf(parameters.ProcedureNameFilter, StringComparison.OrdinalIgnoreCase) != -1);
+                filteredResult = currentCache.Where(i => i.ProcedureName.IndexOf(parameters.ProcedureNameFilter, StringComparison.OrdinalIgnoreCase) != -1);
             }
             else
             {
-                filteredResult = cache;
+                filteredResult = currentCache;
             }
 
             if (!parameters.ShowIsReceivedAlsoFilter)
@@ -115,19 +120,21 @@ namespace App.Messages
 
         public void SetInfo(Guid depositCode, InfoAboutDeposit newInfoAboutDeposit)
         {
-            // Touches the cache only, not the database; it does nothing before the first load, but
-            // throws if the dictionary is still null.
-            if (!_cachedpersonsDictionary.ContainsKey(depositCode))
-                return;
-
-            ProcedureItem managerProcedureDataModel = null;
-
-            _cachedpersonsDictionary.TryGetValue(depositCode, out managerProcedureDataModel);
-
-            if (managerProcedureDataModel != null)
+            // Touches the cache only, not the database; it does nothing before the first load.
+            lock (lockCacheObj)
             {
-                managerProcedureDataModel.SumOnDeposit = newInfoAboutDeposit.TransferredToDeposit;
-                managerProcedureDataModel.IsReceived = newInfoAboutDeposit.IsReceived;
+                if (_cachedpersonsDictionary == null || !_cachedpersonsDictionary.ContainsKey(depositCode))
+                    return;
+
+                ProcedureItem managerProcedureDataModel = null;
+
+                _cachedpersonsDictionary.TryGetValue(depositCode, out managerProcedureDataModel);
+
+                if (managerProcedureDataModel != null)
+                {
+                    managerProcedureDataModel.SumOnDeposit = newInfoAboutDeposit.TransferredToDeposit;
+                    managerProcedureDataModel.IsReceived = newInfoAboutDeposit.IsReceived;
+                }
             }
         }
 
