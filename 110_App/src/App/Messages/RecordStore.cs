@@ -35,9 +35,9 @@ namespace App.Messages
                 dbconn = GetAndValidateConnection(ref connection, transaction);
                 SentMessageRepository dbExecutor = new SentMessageRepository(dbconn);
 
-                // The existence check runs before the transaction starts and with no transaction,
-                // so it sees only committed rows.
-                var isRecordMissing = !dbExecutor.Exists(claim.Id, null);
+                // The existence check runs before this method starts its own transaction, under the
+                // caller's transaction if one was given, so it sees that transaction's rows too.
+                var isRecordMissing = !dbExecutor.Exists(claim.Id, transaction);
                 // A transaction is started only when the caller gave none; this method then owns
                 // it and alone commits or rolls it back.
                 currentTransaction = transaction ?? dbconn.BeginTransaction(IsolationLevel.ReadCommitted);
