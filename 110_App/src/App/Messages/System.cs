@@ -147,6 +147,7 @@ namespace App.Messages {
                     newLocation.RowNumber = match.RowNumber;
                     newLocation.HeaderMap = match.HeaderMap;
                     newLocation.SheetDataIndex = match.SheetDataIndex;
+                    newLocation.WorksheetIndex = match.WorksheetIndex;
                     var location = newLocation;
                     locationCache.Add(path, location);
                 }
@@ -160,14 +161,13 @@ namespace App.Messages {
                 return null;
             }
             var location = locationCache[path];
-            // The cached entry never has WorksheetIndex assigned, so it stays 0 here and the first
-            // worksheet part is always used on a cache hit.
+            // The cached entry holds the worksheet index found during analysis, so the same
+            // worksheet part is used on a cache hit.
             var sheetData = workbookPart.WorksheetParts.ElementAt(location.WorksheetIndex).Worksheet.Descendants<SheetData>().ElementAt(location.SheetDataIndex);
             var match = new HeaderMatch();
             match.SheetContent = sheetData;
-            // The match's WorksheetIndex is filled from SheetDataIndex, so on a cache hit the two
-            // properties hold the same value.
-            match.WorksheetIndex = location.SheetDataIndex;
+            // The match's WorksheetIndex is filled from the cached worksheet index.
+            match.WorksheetIndex = location.WorksheetIndex;
             match.HeaderMap = location.HeaderMap;
             match.RowNumber = location.RowNumber;
             match.SheetDataIndex = location.SheetDataIndex;
@@ -196,6 +196,7 @@ namespace App.Messages {
                     if (foundSheetData != null) {
                         break;
                     }
+                    rowNumber = 1;
                     foreach (var row in sheetData.Elements<Row>()) {
                         if (foundSheetData != null) {
                             break;
@@ -225,14 +226,15 @@ namespace App.Messages {
                             sheetDataIndex = currentSheetDataIndex;
                             break;
                         }
-                        // The counter is not reset between sheet data blocks or worksheets, so
-                        // rows scanned in earlier sheets add to the header row number of a later
-                        // one.
+                        // The counter is reset for each sheet data block, so rows scanned in
+                        // earlier sheets do not add to the header row number of a later one.
                         rowNumber++;
                     }
                     currentSheetDataIndex++;
                 }
-                worksheetIndex++;
+                if (foundSheetData == null) {
+                    worksheetIndex++;
+                }
             }
             if (foundSheetData != null) {
                 var match = new HeaderMatch();
@@ -338,14 +340,17 @@ namespace App.Messages {
             if (text == null) {
                 return default;
             }
-            // The formats are iterated but never passed to the parser, so each pass runs the same
-            // invariant-culture parse and the loop acts as at most one attempt.
+            // Each format is tried as an exact invariant-culture parse; a general invariant-culture
+            // parse follows for text matching none of them.
             string[] formats = { StringTable.ci(), StringTable.cMx(), StringTable.LocalText510() };
             foreach (string format in formats) {
                 var date = default(DateTime);
-                if (DateTime.TryParse(text, CultureInfo.InvariantCulture, DateTimeStyles.None, out date)) {
+                if (DateTime.TryParseExact(text, format, CultureInfo.InvariantCulture, DateTimeStyles.None, out date)) {
                     return date;
                 }
+            }
+            if (DateTime.TryParse(text, CultureInfo.InvariantCulture, DateTimeStyles.None, out DateTime parsedDate)) {
+                return parsedDate;
             }
 
             // Serial day numbers as stored by spreadsheets are accepted as a fallback, parsed with
