@@ -731,7 +731,7 @@ namespace App.Permissions
     /// Accepts the same three scopes as DeleteCreditorMeeting, for single codes and for sets, and
     /// takes its error text from its own table entry.
     /// </summary>
-    [Command("DeleteCreditorMeeting")]
+    [Command("DeleteWorkerMeeting")]
     class DeleteCreditorMeetingAlt : CommandBase
     {
         public override string ErrorMessage() { return string.Format(StringTable.DeleteCreditorMeetingAlt()); }
