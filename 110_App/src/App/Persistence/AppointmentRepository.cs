@@ -169,8 +169,8 @@ namespace App.Persistence {
             DateTime? appointmentDate = this.CalcAppointmentDate(procedure, principalProcedureResult);
 
             // When the source date is missing, CalcAppointmentDate returns default(DateTime).
-            // IsEmptyDate only treats 1900-01-01 as empty, so a date of 0001-01-01 still reaches
-            // the insert below.
+            // IsEmptyDate treats that value and 1900-01-01 as empty, so neither reaches the
+            // insert below.
             if (this.IsEmptyDate(appointmentDate))
                 return;
 
@@ -413,9 +413,9 @@ namespace App.Persistence {
         }
 
         private bool IsEmptyDate(DateTime dtValue) {
-            // Only exactly 1900-01-01 00:00 counts as empty. DateTime.MinValue does not.
+            // Exactly 1900-01-01 00:00 and DateTime.MinValue count as empty.
             DateTime compareDT = new DateTime(1900, 1, 1);
-            if (DateTime.Compare(dtValue, compareDT) == 0)
+            if (dtValue == DateTime.MinValue || DateTime.Compare(dtValue, compareDT) == 0)
                 return true;
             return false;
         }
