@@ -210,9 +210,10 @@ namespace App.Persistence
                     DatabaseHelpers.AddTypedParameter(cmd, "managerid", DbType.Guid, procedureInfo.ManagerId);
                     DatabaseHelpers.AddTypedParameter(cmd, "proceduretypeid", DbType.Guid, procedureInfo.ProcedureType);
                     DatabaseHelpers.AddTypedParameter(cmd, "debtorid", DbType.Guid, procedureInfo.Debtor.Id);
-                    // procedureinfoid, registrationdate and finishdate are all taken from
-                    // OrderDate.
+                    // procedureinfoid, procedureperformeddate, registrationdate and finishdate
+                    // are all taken from OrderDate.
                     DatabaseHelpers.AddParameter(cmd, "procedureinfoid", procedureInfo.OrderDate);
+                    DatabaseHelpers.AddParameter(cmd, "procedureperformeddate", procedureInfo.OrderDate);
                     DatabaseHelpers.AddTypedParameter(cmd, "procedurefinisheddate", DbType.DateTime, DatabaseHelpers.ToDbValue(procedureInfo.FinishDate));
                     DatabaseHelpers.AddTypedParameter(cmd, "courtid", DbType.Guid, procedureInfo.CourtID);
                     DatabaseHelpers.AddParameter(cmd, "registrationdate", procedureInfo.OrderDate);
@@ -226,10 +227,12 @@ namespace App.Persistence
                     if (!string.IsNullOrEmpty(procedureInfo.NextSessionDate))
                     {
                         DatabaseHelpers.AddTypedParameter(cmd, "nextsessiondate", DbType.DateTime, procedureInfo.NextSessionDateTime);
+                        DatabaseHelpers.AddTypedParameter(cmd, "nextsessiondatetime", DbType.DateTime, procedureInfo.NextSessionDateTime);
                     }
                     else
                     {
                         DatabaseHelpers.AddTypedParameter(cmd, "nextsessiondate", DbType.DateTime, DBNull.Value);
+                        DatabaseHelpers.AddTypedParameter(cmd, "nextsessiondatetime", DbType.DateTime, DBNull.Value);
                     }
                     // Both resolution columns receive the same DateResolution string, or NULL when
                     // it is empty.
