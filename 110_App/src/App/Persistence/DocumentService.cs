@@ -45,7 +45,7 @@ using System.Collections.Generic;
             : this() {         
             id_структуры = id_Struct;
             LoadSettings(Структура.настройки);
-            Структура.id_родителя = id_Struct;
+            Структура.id_родителя = id_Structure;
             if (Настройки != string.Empty) {
                 Структура.настройки = Настройки; 
                 LoadSettings(Настройки);
