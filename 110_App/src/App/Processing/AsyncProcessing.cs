@@ -238,18 +238,21 @@ namespace App.Processing
             this.tLog.Debug(StringTable.GetString23435());
             // The thread is paused while the state and the loader's Mode flag change, so it does
             // not observe them half set.
-            WorkThread.Suspend();
-            // Run checks IsSuspended before and after reporting Ready and then leaves its loop.
-            // Setting this state is what stops the worker.
-            this.State = WorkerState.Suspended;
-            if (this.tFilter != null)
+            lock (this.tObjLock)
             {
-                // Tells the running loader that the worker is suspended. Loaders check their Label
-                // flag and return early.
-                this.tFilter.Mode = this.IsSuspended;
+                WorkThread.Suspend();
+                // Run checks IsSuspended before and after reporting Ready and then leaves its loop.
+                // Setting this state is what stops the worker.
+                this.State = WorkerState.Suspended;
+                if (this.tFilter != null)
+                {
+                    // Tells the running loader that the worker is suspended. Loaders check their Label
+                    // flag and return early.
+                    this.tFilter.Mode = this.IsSuspended;
+                }
+                this.tLog.Debug(StringTable.GetString23436());
+                WorkThread.Resume();
             }
-            this.tLog.Debug(StringTable.GetString23436());
-            WorkThread.Resume();
             // Waits until Run signals tLockAccess on exit, so Release returns only after the
             // thread has stopped.
             this.GetProcessedCount();
@@ -283,6 +286,7 @@ namespace App.Processing
             if (base.IsServer)
             {
                 this.tLog.Debug(StringTable.GetString23444() + ((ReportWorker)this).GetProcessedCount().Message);
+                this.tLockAccess.Set();
                 throw new System.ApplicationException(StringTable.GetString23445() + ((ReportWorker)this).GetProcessedCount().Message, ((ReportWorker)this).GetProcessedCount());
             }
             this.tLog.Debug(StringTable.GetString23446());
@@ -310,7 +314,13 @@ namespace App.Processing
                         this.tLog.Debug(StringTable.GetString23450());
                         break;
                     }
-                    this.State = WorkerState.Ready;
+                    lock (this.tObjLock)
+                    {
+                        if (this.tState != WorkerState.Suspended)
+                        {
+                            this.tState = WorkerState.Ready;
+                        }
+                    }
                     // Releases the thread that is waiting in ReadLastSequence, SetLoader or
                     // GetProcessedCount.
                     this.tLockAccess.Set();
