@@ -157,7 +157,7 @@ public class SpreadsheetWrapper : ComWrapperBase, IWorksheetView
 
     public bool IsVisibleAt(int index)
     {
-	return ComBoolConverter.IsComTrue(Invoke(StringTable.GetString23318()));
+	return ComBoolConverter.IsComTrue(Invoke(StringTable.GetString23318(), index));
     }
 
     /// <summary>
