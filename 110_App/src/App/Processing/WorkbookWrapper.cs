@@ -261,11 +261,11 @@ internal class WorkbookWrapper : ComWrapperBase, IChartSettings
     }
 
     /// <summary>
-    /// size is not passed to the call.
+    /// size is passed to the call.
     /// </summary>
     public void Resize(int size)
     {
-	Invoke(StringTable.GetString19968());
+	Invoke(StringTable.GetString19968(), size);
     }
 
     public bool IsReady()
