@@ -11,7 +11,7 @@ namespace App.Quarters
 			bool writeAllow = false;
 			bool writeDeny = false;
 
-			// Rules for every account in the list are considered, explicit and inherited alike.
+			// Rules for the current user and its groups are considered, explicit and inherited alike.
 			FileSecurity accessControlList = File.GetAccessControl(filePath);
 
 			if (accessControlList == null)
@@ -26,6 +26,9 @@ namespace App.Quarters
 			{
 				// Write is a combined flag, so a rule granting only some of its bits is ignored.
 				if ((FileSystemRights.Write & rule.FileSystemRights) != FileSystemRights.Write)
+					continue;
+
+				if (!AppliesToCurrentUser(rule))
 					continue;
 
 				// A single Deny outweighs any number of Allows; no matching rule also means false.
@@ -60,6 +63,9 @@ namespace App.Quarters
 				if ((FileSystemRights.Read & rule.FileSystemRights) != FileSystemRights.Read)
 					continue;
 
+				if (!AppliesToCurrentUser(rule))
+					continue;
+
 				if (rule.AccessControlType == AccessControlType.Allow)
 					readAllow = true;
 				else if (rule.AccessControlType == AccessControlType.Deny)
@@ -67,6 +73,15 @@ namespace App.Quarters
 			}
 
 			return readAllow && !readDeny;
+		}
+
+		private static bool AppliesToCurrentUser(FileSystemAccessRule rule)
+		{
+			using (WindowsIdentity identity = WindowsIdentity.GetCurrent())
+			{
+				return rule.IdentityReference.Equals(identity.User)
+					|| (identity.Groups != null && identity.Groups.Contains(rule.IdentityReference));
+			}
 		}
 	}
 }
