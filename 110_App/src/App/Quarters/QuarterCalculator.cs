@@ -65,10 +65,10 @@ namespace App.Quarters
         }
         public static List<Quarter> GetQuartersContaining(DateTime date)
         {
-            // Strict comparison excludes a quarter whose start equals the date exactly, so
-            // midnight on 1 April yields only the first quarter.
+            // Inclusive comparison keeps a quarter whose start equals the date exactly, so
+            // midnight on 1 April yields the first and second quarters.
             return (from quarter in GetQuartersOfYear(date.Year)
-                    where quarter.StartDate < date
+                    where quarter.StartDate <= date
                     select quarter).ToList();
         }
         public static QuarterPart GetQuarterPart(DateTime date)
@@ -94,9 +94,9 @@ namespace App.Quarters
         }
         public static bool ContainsDate(Quarter quarter, DateTime date)
         {
-            // Both bounds are inclusive, but EndDate is midnight of the quarter's last day, so a
-            // date with a time of day later than midnight on that last day is outside the quarter.
-            return date >= quarter.StartDate && date <= quarter.EndDate;
+            // Both bounds are inclusive; EndDate is midnight of the quarter's last day, so only the
+            // calendar day of the date is compared with it and any time on that last day is inside.
+            return date >= quarter.StartDate && date.Date <= quarter.EndDate;
         }
         public static bool IsWithinRecentDays(DateTime date)
         {
