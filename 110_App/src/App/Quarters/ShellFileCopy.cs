@@ -53,12 +53,17 @@ namespace App.Quarters
 		{
 			try
 			{
-				// FileMode.Open without an access argument asks for read and write access. Only an
-				// access denial returns false; a missing or locked file throws.
+				// FileMode.Open without an access argument asks for read and write access. An
+				// access denial, a missing file or a locked file returns false.
 				using (new FileStream(fileName, FileMode.Open))
 				{}
 			}
 			catch (UnauthorizedAccessException ex)
+			{
+				Log.ErrorFormat(ex.Message);
+				return false;
+			}
+			catch (IOException ex)
 			{
 				Log.ErrorFormat(ex.Message);
 				return false;
