@@ -748,9 +748,8 @@ namespace App.Records
             item.a = MatchedRecord.IdentifierValue4;
             Guid groupId = RecordHelper.GetEnumGuid(RecordHelper.AssetKind.Receivables);
             item.B = groupId;
-            // The row number saved here is the line index within its section, not the running
-            // counter passed by reference.
-            item.b = (long)lineNumber;
+            // The row number saved here is the running counter passed by reference.
+            item.b = number;
             item.U = true;
             double total = 0d;
             double debt;
@@ -778,13 +777,12 @@ namespace App.Records
             item.E = total;
             item.v = item.E;
             DebtorsDebtItem debtItem = new DebtorsDebtItem() { GroupId = groupId, AccountsReceivableStatus = AccountsReceivableStatuses.NotPayed };
-            // The case file is dereferenced without a check, so a receivable with no matching case
-            // file throws. The secured variant handles null instead.
-            if (!string.IsNullOrEmpty(caseFile.Status))
+            // A receivable with no matching case file is saved without a name or tax number.
+            if (caseFile != null && !string.IsNullOrEmpty(caseFile.Status))
             {
                 debtItem.Name = caseFile.Status;
             }
-            if (!string.IsNullOrEmpty(caseFile.Notes))
+            if (caseFile != null && !string.IsNullOrEmpty(caseFile.Notes))
             {
                 debtItem.INN = caseFile.Notes;
             }
@@ -828,7 +826,7 @@ namespace App.Records
             item.a = MatchedRecord.IdentifierValue4;
             Guid groupId = RecordHelper.GetEnumGuid(RecordHelper.AssetKind.Receivables);
             item.B = groupId;
-            item.b = (long)lineNumber;
+            item.b = number;
             item.U = true;
             double debt;
             if (double.TryParse(asset.City.Replace(StringTable.BJ(), StringTable.Pf()), out debt))
@@ -935,7 +933,7 @@ namespace App.Records
             DebtAccount.ItemListRow item = RecordRepository2.CreateRecord(property);
             bool hasErrors = false;
             string nameFormat = StringTable.BIV();
-            item.C = string.Format(nameFormat, immovable.aanc, string.Concat(immovable.Reason, StringTable.CCE()), immovable.Details.Occupation);
+            item.C = string.Format(nameFormat, immovable.aanc, string.Concat(immovable.Reason, StringTable.CCE()), immovable.Details?.Occupation);
             if (immovable.aanc == string.Empty)
             {
                 hasErrors = true;
@@ -1396,9 +1394,18 @@ namespace App.Records
                     hasErrors = true;
                 }
                 string ownerForm = string.IsNullOrEmpty(share.Year) ? string.Empty : TextUtils.DeclinePhrase(share.Year, Padezh.PrepositionalNoPreposition);
-                // Model must be an integer that is a valid index into the eight legal forms above,
-                // or the import aborts.
-                string legalForm = TextUtils.DeclinePhrase(legalForms[int.Parse(share.Model)], Padezh.Genitive);
+                // Model is an index into the eight legal forms above; non-empty text that is not a
+                // number flags the line.
+                string legalForm = string.Empty;
+                int formIndex;
+                if (int.TryParse(share.Model, out formIndex))
+                {
+                    legalForm = TextUtils.DeclinePhrase(legalForms[formIndex], Padezh.Genitive);
+                }
+                else
+                {
+                    hasErrors = hasErrors || !string.IsNullOrEmpty(share.Model);
+                }
                 item.C = string.Format(StringTable.dum(), new object[] { ownerForm, legalForm, share.Label, share.Details.Occupation });
                 item.a = MatchedRecord.IdentifierValue4;
                 Guid groupId = RecordHelper.GetEnumGuid(RecordHelper.AssetKind.Shares);
@@ -1800,7 +1807,8 @@ namespace App.Records
             entry.B = account.Reference;
             // The new account becomes the main one only if the debtor has no current account
             // marked as main.
-            if (existingAccounts.A.Rows.Cast<AccountSet.AccountEntry>().Any(x => !x.Q() && x.C))
+            if (existingAccounts.A.Rows.Cast<AccountSet.AccountEntry>().Any(x => !x.Q() && x.C)
+                || accounts.A.Rows.Cast<AccountSet.AccountEntry>().Any(x => x != entry && !x.Q() && x.C))
             {
                 entry.C = false;
             }
