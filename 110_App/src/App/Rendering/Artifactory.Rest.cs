@@ -159,15 +159,17 @@ namespace App.Rendering
             PledgeAccountSection = null;
             SeizedHousingAccountSection = null;
             SpouseSection = null;
-            // Holds the 15 identifiers of this form's own fields, one per FormField attribute
-            // above (889 and 890 are not listed). Update it whenever a field is added or removed.
-            fieldIds = new long[15]
+            // Holds the 17 identifiers of this form's own fields, one per FormField attribute
+            // above. Update it whenever a field is added or removed.
+            fieldIds = new long[17]
             {
                 20L,
                 552L,
                 553L,
                 554L,
                 561L,
+                889L,
+                890L,
                 559L,
                 580L,
                 615L,
@@ -549,9 +551,9 @@ namespace App.Rendering
         private object separator12;
 
         /// <summary>
-        /// This field shares identifier 17 with RulingDate, so both show the same source value.
+        /// This field has its own identifier, separate from RulingDate.
         /// </summary>
-        [FormField(17L, "Дата_введения", "«__» _____ 20__ г.")]
+        [FormField(73L, "Дата_введения", "«__» _____ 20__ г.")]
         [Caption("Дата введения")]
         protected XmlFieldElement IntroductionDate;
 
@@ -742,7 +744,7 @@ namespace App.Rendering
 
         /// <summary>
         /// Requested identifiers for this form. Some declared fields, such as 710, 852's neighbours
-        /// 860 and 861, 873 and 874, are not listed, while 73 and 666 appear without a matching
+        /// 860 and 861, 873 and 874, are not listed, while 666 appears without a matching
         /// field here.
         /// </summary>
         protected static long[] ProcedureFieldIds = new long[40]
@@ -809,11 +811,12 @@ namespace App.Rendering
         public override long[] GetFieldIds()
         {
             // Combines the procedure identifiers with those of the court, publication and
-            // insurance sections that are merged in the constructor. Acting-manager identifiers
-            // are not added here.
+            // insurance sections that are merged in the constructor, plus the acting-manager
+            // identifiers.
             ArrayList arrayList = new ArrayList();
             arrayList.AddRange(ProcedureFieldIds);
             arrayList.AddRange(ArbitrationCourtForm.CourtFieldIds);
+            arrayList.AddRange(ActingManagerForm.ActingManagerFieldIds);
             arrayList.AddRange(PublicationForm.PublicationFieldIds);
             arrayList.AddRange(InsuranceAgreementForm.InsuranceFieldIds);
             return (long[])arrayList.ToArray(typeof(long));
