@@ -354,8 +354,7 @@ namespace App.Rendering
 								}
 								else
 								{
-									prefix = prefix + "." + form.GetName();
-									CollectNestedFieldKeys(child, keys, prefix);
+									CollectNestedFieldKeys(child, keys, prefix + "." + form.GetName());
 								}
 							}
 							IEnumerator enumerator2 = default(IEnumerator);
@@ -443,7 +442,7 @@ namespace App.Rendering
 		/// </summary>
 		private static void AppendElementType(XmlDocument document, XmlNode parent, string name)
 		{
-			XmlNode xmlNode = document.SelectSingleNode("//ElementType[@name='" + name);
+			XmlNode xmlNode = document.SelectSingleNode("//ElementType[@name='" + name + "']");
 			if (xmlNode != null)
 			{
 				XmlNode xmlNode2 = document.CreateElement("element");
@@ -467,7 +466,9 @@ namespace App.Rendering
 			{
 				XmlDocument xmlDocument = base.ToXml();
 				XmlNode xmlNode = xmlDocument.CreateElement("complexType");
-				xmlDocument.SelectSingleNode("/xsd:schema").AppendChild(xmlNode);
+				XmlNamespaceManager namespaceManager = new XmlNamespaceManager(xmlDocument.NameTable);
+				namespaceManager.AddNamespace("xsd", xmlDocument.DocumentElement.GetNamespaceOfPrefix("xsd"));
+				xmlDocument.SelectSingleNode("/xsd:schema", namespaceManager).AppendChild(xmlNode);
 				AppendElementType(xmlDocument, xmlNode, "411");
 				AppendElementType(xmlDocument, xmlNode, "413");
 				AppendElementType(xmlDocument, xmlNode, "412");
