@@ -190,7 +190,12 @@ namespace Reporting
         {
             if (aa == null || ab == null)
                 return false;
-            return aa.Items == ab.Items && aa.Root() == ab.Root();
+            if (aa.Root() != ab.Root() || aa.Items.Count != ab.Items.Count)
+                return false;
+            for (int ac = 0; ac < aa.Items.Count; ac++)
+                if (!object.Equals(aa.Items[ac], ab.Items[ac]))
+                    return false;
+            return true;
         }
 
         public bool HasPending()
