@@ -43,7 +43,7 @@ namespace App.Reporting2
 					result = documents.document[0].file_name;
 				}
 			}
-			else if (!documents.document[0].Isfile_nameNull())
+			else if (documents.document.Count > 0 && !documents.document[0].Isfile_nameNull())
 			{
 				result = documents.document[0].file_name;
 			}
