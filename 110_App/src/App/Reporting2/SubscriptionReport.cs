@@ -87,15 +87,19 @@ namespace App.Reporting2
                     if (QueryMERSBelayData)
                     {
                         // When rows already exist, the loop stops at the match for this message.
-                        // If none matches, SubmissionRow is left on the last row scanned, and that
-                        // row is overwritten.
+                        // If none matches, the message is skipped and no row is changed.
+                        SubmissionRow = null;
                         foreach (CreditorRegistry.R.evd existingRow in SubmissionData.A)
                         {
-                            SubmissionRow = existingRow;
-                            if (SubmissionRow.A == OblID && SubmissionRow.a == this.ReportRefId && SubmissionRow.B == this.abju && SubmissionRow.b == msg.Identifier)
+                            if (existingRow.A == OblID && existingRow.a == this.ReportRefId && existingRow.B == this.abju && existingRow.b == msg.Identifier)
                             {
+                                SubmissionRow = existingRow;
                                 break;
                             }
+                        }
+                        if (SubmissionRow == null)
+                        {
+                            continue;
                         }
                     }
                     else
