@@ -278,8 +278,8 @@ namespace App.Reports
                             var duplicateHolder = new ReportGroup
                             {
                                 Reference = string.Format(StringTable.SeeInvoiceProfile, GetCounterpartyName(debtorOrganization)),
-                                Inn = string.IsNullOrEmpty(debtorOrganization.Inn) ? StringTable.NotSignedPlaceholder : debtorOrganization.Inn,
-                                Ogrn = string.IsNullOrEmpty(debtorOrganization.Ogrn) ? StringTable.NotSignedPlaceholder : debtorOrganization.Ogrn,
+                                Inn = debtorOrganization == null || string.IsNullOrEmpty(debtorOrganization.Inn) ? StringTable.NotSignedPlaceholder : debtorOrganization.Inn,
+                                Ogrn = debtorOrganization == null || string.IsNullOrEmpty(debtorOrganization.Ogrn) ? StringTable.NotSignedPlaceholder : debtorOrganization.Ogrn,
                                 BankDetails = GetBankDetails(debtorOrganization),
                             };
 
@@ -301,8 +301,8 @@ namespace App.Reports
                     {
                         	Name = ReportGroup.GetCaption(violation.Status, violation.Version, violation.IsActive),
                         	Reference = GetCounterpartyName(debtorOrganization),
-                        	Inn = string.IsNullOrEmpty(debtorOrganization.Inn) ? StringTable.NotSignedPlaceholder : debtorOrganization.Inn,
-                        	Ogrn = string.IsNullOrEmpty(debtorOrganization.Ogrn) ? StringTable.NotSignedPlaceholder : debtorOrganization.Ogrn,
+                        	Inn = debtorOrganization == null || string.IsNullOrEmpty(debtorOrganization.Inn) ? StringTable.NotSignedPlaceholder : debtorOrganization.Inn,
+                        	Ogrn = debtorOrganization == null || string.IsNullOrEmpty(debtorOrganization.Ogrn) ? StringTable.NotSignedPlaceholder : debtorOrganization.Ogrn,
                         	BankDetails = GetBankDetails(debtorOrganization),
                         	Amount = violation.Amount
                     };
@@ -426,9 +426,9 @@ namespace App.Reports
                 overallCostString.Value = h.Amount;
                 ++headerColumn;
 
-                // This is the entry added last, not the one written last. The loop below runs in
-                // descending date order, so the extended merge can fall on any row.
-                PaymentEntry lastRowInSection = h.Payments.Last();
+                // This is the entry written last. The loop below runs in descending date order,
+                // so the extended merge falls on the final payment row.
+                PaymentEntry lastRowInSection = h.Payments.OrderByDescending(p => p.Date).Last();
 
                 foreach (PaymentEntry row in h.Payments.OrderByDescending(p => p.Date))
                 {
