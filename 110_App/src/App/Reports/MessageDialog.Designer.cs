@@ -645,9 +645,12 @@ UseShellExecute = true };
                 Log.ErrorFormat($"Результат события создания документа", ex);
             }
 
-            _worker.DoWork -= new System.ComponentModel.DoWorkEventHandler(this.OnDocumentWorkerDoWork);
-            _worker.RunWorkerCompleted -= new System.ComponentModel.RunWorkerCompletedEventHandler(this.OnDocumentWorkerCompleted);
-            _worker = null;
+            ((System.ComponentModel.BackgroundWorker)sender).DoWork -= new System.ComponentModel.DoWorkEventHandler(this.OnDocumentWorkerDoWork);
+            ((System.ComponentModel.BackgroundWorker)sender).RunWorkerCompleted -= new System.ComponentModel.RunWorkerCompletedEventHandler(this.OnDocumentWorkerCompleted);
+            if (_worker == sender)
+            {
+                _worker = null;
+            }
         }
 
         private void OnFormLoad(object sender, System.EventArgs args)
@@ -677,7 +680,7 @@ UseShellExecute = true };
             string[] parts = text.Split(new char[] { ' ', '-' });
             if (System.Linq.Enumerable.Count(parts) == 4)
             {
-                formatted = $"{parts[0]}, обл. {parts[1]}, р-н {parts[2]}, {parts[3]}";
+                formatted = $"{parts[0]}-{parts[1]}-{parts[2]} {parts[3]}";
             }
 
             return formatted;
