@@ -711,7 +711,7 @@ namespace App.Reports
 			result.AppendLine(StringTable.brX());
 			result.AppendLine(StringTable.brX());
 			result.AppendLine(StringTable.Eic());
-			result.AppendLine(StringTable.BoU());
+			result.AppendLine(StringTable.BoY());
 			result.AppendLine(StringTable.BoZ());
 			result.AppendLine(StringTable.Vj());
 			return result.ToString();
