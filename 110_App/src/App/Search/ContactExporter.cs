@@ -69,8 +69,11 @@ namespace App.Search
             }
             string text = Conversions.ToString(filter);
             ContactQuery query = new ContactQuery();
-            // Unlike Initialize, this reads listSource without a null check.
-            query.Name(this.listSource.Options.A());
+            // Like Initialize, this reads listSource only when it is not null.
+            if (!Information.IsNothing(this.listSource))
+            {
+                query.Name(this.listSource.Options.A());
+            }
             yield return this.ToRows(this.syncManager.FetchContacts(text, query));
         }
 
