@@ -71,11 +71,19 @@ namespace App.Search
 				{
 					foreach (string columnName in columnNames)
 					{
-						// A row that matches in several columns is added once per matching column,
-						// so it can appear more than once in a batch.
+						// A row that matches in several columns is added once, at its first
+						// matching column.
+						int countBefore = matches.Count;
+						bool batched = false;
 						foreach (object batch in FindMatches(row, columnName, filter, matches))
 						{
+							batched = true;
 							yield return batch;
+						}
+
+						if (batched || matches.Count != countBefore)
+						{
+							break;
 						}
 					}
 				}
