@@ -681,7 +681,7 @@ namespace App.Search
             this.AutoScaleDimensions = new SizeF(96f, 96f);
             this.AutoScaleMode = AutoScaleMode.Dpi;
             this.searchBox.VirtualTextBox.BackColor = Color.White;
-            this.searchBox.VirtualTextBox.ForeColor = Color.White;
+            this.searchBox.VirtualTextBox.ForeColor = Color.Black;
             this.FilterList.AutoSize = true;
             this.FilterLabelsPanel.AutoSize = true;
         }
@@ -1446,7 +1446,7 @@ namespace App.Search
                         this.PreviewList.Items.Add(new DisplayItem());
                         this.AddItem(new DisplayItem(debtor.Description, Color.Black, font2));
                     }
-                    string str2 = debtor.PostIndex + StringTable.Space() + debtor.Address + StringTable.Space() + debtor.Address;
+                    string str2 = (debtor.PostIndex + StringTable.Space() + debtor.Address).Trim();
                     if (!string.IsNullOrEmpty(str2))
                     {
                         this.PreviewList.Items.Add(new DisplayItem());
