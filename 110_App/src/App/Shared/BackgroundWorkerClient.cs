@@ -188,8 +188,8 @@ namespace App.Shared
             }
             finally
             {
-                // Dispose calls Shutdown, which clears the static instance, so a later StartWorker
-                // builds a new client.
+                // Dispose calls Shutdown, which clears the static instance if it still holds this
+                // client, so a later StartWorker builds a new client.
                 Dispose();
             }
         }
@@ -277,7 +277,7 @@ namespace App.Shared
                 writer = null;
                 pipe = null;
             }
-            SetInstance(null);
+            System.Threading.Interlocked.CompareExchange(ref instance, null, this);
         }
         public void Dispose()
         {
