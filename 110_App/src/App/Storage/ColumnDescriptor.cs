@@ -240,7 +240,7 @@ namespace App.Storage
             _results_lines.Add(ReportLine.Line2100, results_line(ReportLine.Line2100, StringTable.BGZ(), ReportLine.Line2200));
             _results_lines.Add(ReportLine.Line2210, results_line(ReportLine.Line2210, StringTable.BGz(), ReportLine.Line2200));
             _results_lines.Add(ReportLine.Line2220, results_line(ReportLine.Line2220, StringTable.BgA(), ReportLine.Line2200));
-            _results_lines.Add(ReportLine.Line2200, results_line(ReportLine.Line2200, StringTable.Bga(), ReportLine.Line2200));
+            _results_lines.Add(ReportLine.Line2200, results_line(ReportLine.Line2200, StringTable.Bga(), ReportLine.Line2300));
             _results_lines.Add(ReportLine.Line2310, results_line(ReportLine.Line2310, StringTable.BgB(), ReportLine.Line2300));
             _results_lines.Add(ReportLine.Line2320, results_line(ReportLine.Line2320, StringTable.Bgb(), ReportLine.Line2300));
             _results_lines.Add(ReportLine.Line2330, results_line(ReportLine.Line2330, StringTable.BgC(), ReportLine.Line2300));
