@@ -112,9 +112,10 @@ namespace App.Storage
                 {
                     // A missing bank name is filled from the first contact of the project's
                     // address record and written back onto the account entry itself. An empty
-                    // contact list throws here.
-                    var b = AddressRepository.LoadByKey(this.GetAccount().Project, null, null).Contacts[0];
-                    this.GetAccount().BankName = b.Name;
+                    // contact list leaves the bank name as it is.
+                    var contacts = AddressRepository.LoadByKey(this.GetAccount().Project, null, null).Contacts;
+                    if (contacts.Any())
+                        this.GetAccount().BankName = contacts[0].Name;
                 }
             }
 
