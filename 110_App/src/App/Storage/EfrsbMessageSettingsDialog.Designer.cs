@@ -155,10 +155,10 @@ namespace App.Storage
             this.CbEMailAU().AutoSize = true;
             this.CbEMailAU().Location = new System.Drawing.Point(10, 91);
             this.CbEMailAU().Margin = new System.Windows.Forms.Padding(5);
-            this.CbEMailAU().Name = "cbMobilePhoneAU";
+            this.CbEMailAU().Name = "cbEMailAU";
             this.CbEMailAU().Size = new System.Drawing.Size(93, 17);
             this.CbEMailAU().TabIndex = 6;
-            this.CbEMailAU().Text = "Мобил. телефон";
+            this.CbEMailAU().Text = "E-mail";
             this.CbEMailAU().UseVisualStyleBackColor = true;
             // 
             // cbMobilePhoneAU
@@ -166,10 +166,10 @@ namespace App.Storage
             this.CbMobilePhoneAU().AutoSize = true;
             this.CbMobilePhoneAU().Location = new System.Drawing.Point(10, 64);
             this.CbMobilePhoneAU().Margin = new System.Windows.Forms.Padding(5);
-            this.CbMobilePhoneAU().Name = "cbFaxAU";
+            this.CbMobilePhoneAU().Name = "cbMobilePhoneAU";
             this.CbMobilePhoneAU().Size = new System.Drawing.Size(148, 17);
             this.CbMobilePhoneAU().TabIndex = 5;
-            this.CbMobilePhoneAU().Text = "Факс";
+            this.CbMobilePhoneAU().Text = "Мобил. телефон";
             this.CbMobilePhoneAU().UseVisualStyleBackColor = true;
             // 
             // cbFaxAU
@@ -177,10 +177,10 @@ namespace App.Storage
             this.CbFaxAU().AutoSize = true;
             this.CbFaxAU().Location = new System.Drawing.Point(10, 37);
             this.CbFaxAU().Margin = new System.Windows.Forms.Padding(5);
-            this.CbFaxAU().Name = "cbEMailAU";
+            this.CbFaxAU().Name = "cbFaxAU";
             this.CbFaxAU().Size = new System.Drawing.Size(68, 17);
             this.CbFaxAU().TabIndex = 4;
-            this.CbFaxAU().Text = "E-mail";
+            this.CbFaxAU().Text = "Факс";
             this.CbFaxAU().UseVisualStyleBackColor = true;
             // 
             // tlpCheckBoxes
