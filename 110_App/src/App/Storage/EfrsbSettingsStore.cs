@@ -27,7 +27,7 @@ namespace App.Storage
 			{
 				if (dialog.ShowDialog(owner) == DialogResult.OK)
 				{
-					return dialog.Settings;
+					return dialog.Settings();
 				}
 				return null;
 			}
