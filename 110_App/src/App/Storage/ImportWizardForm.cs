@@ -1340,14 +1340,23 @@ namespace App.Storage
         }
 
         /// <summary>
-        /// The path is stored before ApplyXmlRestrictions runs. If the scan throws, the exception
-        /// comes out of this FileOk handler.
+        /// The path is stored before ApplyXmlRestrictions runs. A file that the scan cannot parse
+        /// is logged and refused here, so the dialog stays open for another choice.
         /// </summary>
         private void OnFileOk(System.Object sender, System.ComponentModel.CancelEventArgs e)
         {
             // Получаем полный путь к выбранному файлу.
             this.PathTextBox.Text = this.OpenDialog.FileName;
-            this.ApplyXmlRestrictions(this.PathTextBox.Text);
+            try
+            {
+                this.ApplyXmlRestrictions(this.PathTextBox.Text);
+            }
+            catch (XmlException exc)
+            {
+                // Ведение протокола.
+                this.log.Error(exc.Message, exc);
+                e.Cancel = true;
+            }
         }
 
         private void EnableAllChecks()
@@ -1366,8 +1375,7 @@ namespace App.Storage
         /// StringTable.BCc namespace. All checks are re-enabled first, so the scan reflects only
         /// the current file. If the first file locks a box and a second file does not, the box is
         /// enabled again. Note and Properties are not scanned here. Note is handled afterwards by
-        /// RefreshNoteCheck. A file that cannot be opened or parsed throws out of this method and
-        /// out of OnFileOk.
+        /// RefreshNoteCheck. A file that cannot be opened or parsed throws out of this method.
         /// </summary>
         public void ApplyXmlRestrictions(string File)
         {
