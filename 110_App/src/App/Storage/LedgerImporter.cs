@@ -344,14 +344,14 @@ namespace App.Storage
             if (equipment.Length > 1 && node.ParentNode != null)
             {
                 // Выбор колонки по родительскому элементу, когда совпадений несколько.
-                KeyValuePair<string, ColumnDescriptor> keyValuePair = NodeColumns.First(f => f.Key == node.ParentNode.Name);
+                KeyValuePair<string, ColumnDescriptor> keyValuePair = NodeColumns.FirstOrDefault(f => f.Key == node.ParentNode.Name);
                 foreach (KeyValuePair<string, ColumnDescriptor> x in equipment)
                 {
                     // Entries are told apart by the hundreds block of their line number: the
                     // candidate whose GetKey()/100 equals the parent's wins, for example 1510 and
                     // 1540 under a parent keyed 1500. When several candidates qualify, the last
                     // one checked wins.
-                    if ((int) x.Value.GetKey()/100 == ((int) keyValuePair.Value.GetKey()/100))
+                    if (keyValuePair.Key != null && (int) x.Value.GetKey()/100 == ((int) keyValuePair.Value.GetKey()/100))
                         field = x;
                 }
             }
