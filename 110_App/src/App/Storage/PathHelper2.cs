@@ -159,8 +159,8 @@ namespace App.Storage
                 Directory.CreateDirectory(folder);
             dialog.InitialDirectory = folder;
 
-            // With no name given, the first page's name is used; if there are no pages, fileName
-            // stays null and Trim below throws.
+            // With no name given, the first page's name is used; if there are no pages, an empty
+            // name is used.
             if (string.IsNullOrEmpty(fileName))
             {
                 DocumentDataSet pages = PageGateway.LoadPagesById(documentId);
@@ -170,7 +170,7 @@ namespace App.Storage
 
             // The extension is appended and then ChangeExtension is applied; for "a.b" this gives
             // "a.b.doc" and then "a.b.doc".
-            fileName = string.Format("{0}.{1}", fileName.Trim(), extension);
+            fileName = string.Format("{0}.{1}", (fileName ?? string.Empty).Trim(), extension);
             dialog.FileName = Path.ChangeExtension(fileName, extension);
 
             if (dialog.ShowDialog() == DialogResult.OK)
