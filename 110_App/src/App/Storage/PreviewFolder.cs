@@ -85,6 +85,11 @@ namespace App.Storage
                         deleted = false;
                         log.Error(StringTable.ClearFolderErrorMessage(), ex);
                     }
+                    catch (IOException ex)
+                    {
+                        deleted = false;
+                        log.Error(StringTable.ClearFolderErrorMessage(), ex);
+                    }
 
                     // When deletion fails, the old folder and its files stay and are listed below.
                     if (deleted)
@@ -225,8 +230,8 @@ namespace App.Storage
             }
             else
             {
-                // Directory.Delete without recursion throws when the target folder is not empty.
-                Directory.Delete(target);
+                // The existing target folder is deleted with its contents and recreated empty.
+                Directory.Delete(target, true);
                 Directory.CreateDirectory(target);
             }
 
