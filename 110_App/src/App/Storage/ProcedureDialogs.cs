@@ -769,36 +769,35 @@ namespace App.Storage
                 {
                     // Each section is read only when the bidding object's lookup method reports
                     // the key. Otherwise the section is null and its fields go out empty.
-                    // Interaction.IIf evaluates both branches, so the indexer also runs when the
-                    // key is missing.
-                    Dictionary<string, object> fillingStart = (Dictionary<string, object>)Interaction.IIf(Conversions.ToBoolean(NewLateBinding.LateGet(bidding, null, StringTable.Bds(), new object[]
+                    // The indexer runs only when the key is reported.
+                    Dictionary<string, object> fillingStart = Conversions.ToBoolean(NewLateBinding.LateGet(bidding, null, StringTable.Bds(), new object[]
                     {
                         StringTable.BdT()
-                    }, null, null, null)), RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(bidding, new object[]
+                    }, null, null, null)) ? (Dictionary<string, object>)RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(bidding, new object[]
                     {
                         StringTable.BdT()
-                    }, null)), null);
-                    Dictionary<string, object> fillingEnd = (Dictionary<string, object>)Interaction.IIf(Conversions.ToBoolean(NewLateBinding.LateGet(bidding, null, StringTable.Bds(), new object[]
+                    }, null)) : null;
+                    Dictionary<string, object> fillingEnd = Conversions.ToBoolean(NewLateBinding.LateGet(bidding, null, StringTable.Bds(), new object[]
                     {
                         StringTable.Bdt()
-                    }, null, null, null)), RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(bidding, new object[]
+                    }, null, null, null)) ? (Dictionary<string, object>)RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(bidding, new object[]
                     {
                         StringTable.Bdt()
-                    }, null)), null);
-                    Dictionary<string, object> auctionDate = (Dictionary<string, object>)Interaction.IIf(Conversions.ToBoolean(NewLateBinding.LateGet(bidding, null, StringTable.Bds(), new object[]
+                    }, null)) : null;
+                    Dictionary<string, object> auctionDate = Conversions.ToBoolean(NewLateBinding.LateGet(bidding, null, StringTable.Bds(), new object[]
                     {
                         StringTable.BdU()
-                    }, null, null, null)), RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(bidding, new object[]
+                    }, null, null, null)) ? (Dictionary<string, object>)RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(bidding, new object[]
                     {
                         StringTable.BdU()
-                    }, null)), null);
-                    Dictionary<string, object> terms = (Dictionary<string, object>)Interaction.IIf(Conversions.ToBoolean(NewLateBinding.LateGet(bidding, null, StringTable.Bds(), new object[]
+                    }, null)) : null;
+                    Dictionary<string, object> terms = Conversions.ToBoolean(NewLateBinding.LateGet(bidding, null, StringTable.Bds(), new object[]
                     {
                         StringTable.Bdu()
-                    }, null, null, null)), RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(bidding, new object[]
+                    }, null, null, null)) ? (Dictionary<string, object>)RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(bidding, new object[]
                     {
                         StringTable.Bdu()
-                    }, null)), null);
+                    }, null)) : null;
                     client.ResourceFilter.SetValue(StringTable.BdV(), fillingStart != null && fillingStart.ContainsKey(StringTable.Bdv()) ? Conversions.ToString(fillingStart[StringTable.Bdv()]) : string.Empty);
                     client.ResourceFilter.SetValue(StringTable.BdW(), fillingStart != null && fillingStart.ContainsKey(StringTable.Bdw()) ? Conversions.ToString(fillingStart[StringTable.Bdw()]) : string.Empty);
                     client.ResourceFilter.SetValue(StringTable.BdX(), fillingEnd != null && fillingEnd.ContainsKey(StringTable.Bdv()) ? Conversions.ToString(fillingEnd[StringTable.Bdv()]) : string.Empty);
@@ -2211,13 +2210,13 @@ namespace App.Storage
             }
             ManagerProcedureDataSet.ManagerProcedureRow procedure = procedures.A[0];
             DebtorTable debtors = DebtorRepository.LoadDebtorDefault(procedure.B);
-            DebtorTable.DebtorRow debtor = debtors.A[0];
             ManagerDataSet managers = DebtorRepository2.B(procedure.A);
-            ManagerDataSet.ManagerRow manager = managers.Managers[0];
             if (!CheckProcedureData(managers, procedures, debtors))
             {
                 return;
             }
+            DebtorTable.DebtorRow debtor = debtors.A[0];
+            ManagerDataSet.ManagerRow manager = managers.Managers[0];
             bool isIndividual = DebtorRepository.IsIndividualDebtor(debtor);
             CreateDocument(isIndividual);
             // Debtor fields are reloaded from the ids on the rows, not from arguments.
