@@ -299,6 +299,7 @@ namespace GALRIRIX.Interop.Application1C.Import
 			if( HasErrorProcess )
 			{
 				log.Debug( "Can't import set task: last import has error. " + ThreadException.Message );
+				ready.Set();
 				throw new ApplicationException( "Can't set task: last import has error. " + ThreadException.Message, ThreadException);
 			}
 			log.Debug("Import set task: ready.");
