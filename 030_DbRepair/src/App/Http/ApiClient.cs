@@ -25,23 +25,23 @@ namespace App.Http
 
     /// <summary>
     /// Builds the URL as BaseUrl, a fixed segment and id, then appends each remaining value with
-    /// its own prefix only when it is non-empty. Values are appended without URL encoding. Throws
+    /// its own prefix only when it is non-empty. Values are URL-encoded. Throws
     /// if the status is not OK.
     /// </summary>
     public void SendFormRequest(string sid, string token, string serveraddr, string servername, string id, string language)
     {
       StringBuilder stringBuilder = new StringBuilder();
-      stringBuilder.Append(this.BaseUrl).Append(StringTable.CachedString338()).Append(id);
+      stringBuilder.Append(this.BaseUrl).Append(StringTable.CachedString338()).Append(Uri.EscapeDataString(id ?? string.Empty));
       if (!string.IsNullOrEmpty(servername))
-        stringBuilder.Append(StringTable.CachedString339()).Append(servername);
+        stringBuilder.Append(StringTable.CachedString339()).Append(Uri.EscapeDataString(servername));
       if (!string.IsNullOrEmpty(serveraddr))
-        stringBuilder.Append(StringTable.CachedString340()).Append(serveraddr);
+        stringBuilder.Append(StringTable.CachedString340()).Append(Uri.EscapeDataString(serveraddr));
       if (!string.IsNullOrEmpty(token))
-        stringBuilder.Append(StringTable.CachedString341()).Append(token);
+        stringBuilder.Append(StringTable.CachedString341()).Append(Uri.EscapeDataString(token));
       if (!string.IsNullOrEmpty(sid))
-        stringBuilder.Append(StringTable.CachedString342()).Append(sid);
+        stringBuilder.Append(StringTable.CachedString342()).Append(Uri.EscapeDataString(sid));
       if (!string.IsNullOrEmpty(language))
-        stringBuilder.Append(StringTable.CachedString343()).Append(language);
+        stringBuilder.Append(StringTable.CachedString343()).Append(Uri.EscapeDataString(language));
       string dataString = stringBuilder.ToString();
       // Must run before ExecuteGet, because CreateRequest reads HeaderInitializer and clears it
       // after one use.
