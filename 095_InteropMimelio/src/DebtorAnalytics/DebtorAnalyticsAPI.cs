@@ -196,7 +196,7 @@ namespace Interop.Mimelio.DebtorAnalytics
                 var getdata = $"?token={Token}&ver={Version}";
                 // The token goes in the query string and the request goes in the POST body as the
                 // form field "json".
-                var postdata = $"json={JsonConvert.SerializeObject(request)}";
+                var postdata = $"json={WebUtility.UrlEncode(JsonConvert.SerializeObject(request))}";
                 res = SendRequest(url, getdata, postdata);
 
                 // This logging runs only after SendRequest returned, so requests that fail are
