@@ -163,7 +163,7 @@ namespace App.Clients
                 string relativePath = string.Format(App.Resources.StringTable.dTC(), this.ApiPath, this.ClientVersion);
                 // The serialized request is wrapped in a format template before it is sent, so the
                 // body is not the raw JSON alone.
-                string data = string.Format(App.Resources.StringTable.dTc(), JsonConvert.SerializeObject(request));
+                string data = string.Format(App.Resources.StringTable.dTc(), WebUtility.UrlEncode(JsonConvert.SerializeObject(request)));
                 var response = UploadText(url, relativePath, data);
                 // The request is logged only after a successful upload. Failures are logged from
                 // the catch blocks.
