@@ -36,10 +36,10 @@ namespace OBVEVO.SharpUtils
             return Enumerable.Range(0, 4).Select(i => GetQuarterByDate(new DateTime(year, i * 3 + 1, 1))).ToList();
         }
 
-        /// <summary>The quarters of the date's year that began before the date.</summary>
+        /// <summary>The quarters of the date's year that began on or before the date.</summary>
         public static List<Quarter> GetPastQuartersForCurrentDate(this DateTime date)
         {
-            return GetQuartersForYear(date.Year).Where(q => q.StartDate < date).ToList();
+            return GetQuartersForYear(date.Year).Where(q => q.StartDate <= date).ToList();
         }
 
         /// <summary>True from fourteen days before the given date (a period's end) on.</summary>
