@@ -67,8 +67,8 @@ namespace OBVEVO.SharpUtils.FileHelper
          }
 
       /// <summary>
-      /// Returns true when the file opens for reading and writing, and false only when access is
-      /// denied. A missing file or a sharing violation throws from FileStream.
+      /// Returns true when the file opens for reading and writing, and false when access is
+      /// denied, the file is missing or another process holds it.
       /// </summary>
       public static bool IsFileLocked(string strSourcePath)
          {
@@ -77,6 +77,11 @@ namespace OBVEVO.SharpUtils.FileHelper
             using (new FileStream(strSourcePath, FileMode.Open)) return true;
             }
          catch (UnauthorizedAccessException e)
+            {
+            logger.ErrorFormat(e.Message);
+            return false;
+            }
+         catch (IOException e)
             {
             logger.ErrorFormat(e.Message);
             return false;
