@@ -368,10 +368,9 @@ namespace GARTARO.Data.CS.Documents.ExportExcel.Model.CreditorClaimHistory
                 format6.Value = row.ClaimSum;
                 colIndex++;
 
-                // This is the last one added, not the earliest date. It is compared by reference,
-                // so the extra merge lands on whichever line that record takes in the descending
-                // order.
-                HistoryExcelRow lastHistoryRow = row.HistoryList.Last(); //Берем последнюю запись в истории погашений
+                // This is the record written last, the earliest date in the descending order, so the
+                // extra merge lands on the final history line.
+                HistoryExcelRow lastHistoryRow = row.HistoryList.OrderByDescending(_ => _.Date).Last(); //Берем последнюю запись в истории погашений
                 foreach (HistoryExcelRow hisRow in row.HistoryList.OrderByDescending(_ => _.Date)) //Выгружаем данные по дате в убывающем порядке
                 {
                     int rec = 0;
