@@ -465,8 +465,6 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 var monetary = debtors.Data.Monetary[i];
                 var contact = GetContactById(contacts, monetary.debtor_id);
                 ImportDebtorsDebtMonetary(monetary, contact, monetaryDS, logMonetary, i + 1, ref debtNumber);
-                // The number is advanced here, but the items are numbered by their position in the
-                // section, numberInSection, not by debtNumber.
                 debtNumber++;
             }
             if (logMonetary.Length != 0)
@@ -778,7 +776,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             var targeItemGroup = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Receivables);
             item.group_id = targeItemGroup;
 
-            item.item_number = numberInSection;
+            item.item_number = (int)debtNumber;
             item.is_personal = true;
 
             double valueTmpDouble = 0;
@@ -857,7 +855,7 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             var targeItemGroup = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Receivables);
             item.group_id = targeItemGroup;
 
-            item.item_number = number;
+            item.item_number = (int)debtNumber;
             item.is_personal = true;
             double balance;
             if (double.TryParse(payments.credited_total.Replace(".", ","), out balance))
@@ -1540,9 +1538,18 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
                 // Declined forms are used in the display name only; the raw codes are kept in the
                 // JSON.
                 string capital = string.IsNullOrEmpty(shares.capital) ? string.Empty : shares.capital.GetTextToPadezh(Declension::Padezh.Accusative);
-                // form_incorporation must be an integer index from 0 to 7 into forms. A missing or
-                // out-of-range value throws, and the whole import fails.
-                string formIncorporation = forms[int.Parse(shares.form_incorporation)].GetTextToPadezh(Declension::Padezh.Genitive);
+                // form_incorporation is an integer index from 0 to 7 into forms; non-empty text that is
+                // not a number flags the entry.
+                string formIncorporation = string.Empty;
+                int formIndex;
+                if (int.TryParse(shares.form_incorporation, out formIndex))
+                {
+                    formIncorporation = forms[formIndex].GetTextToPadezh(Declension::Padezh.Genitive);
+                }
+                else
+                {
+                    error = error || !string.IsNullOrEmpty(shares.form_incorporation);
+                }
                 targetItem.name = string.Format("Доля в {0} {1} {2} ({3})", capital, formIncorporation, shares.name, shares.address.text);
                 targetItem.manproc_id = TargetManProc.manproc_id;
                 var groupId = DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Shares);
@@ -1963,10 +1970,10 @@ namespace OBVEVO.WebForms.Forms.Menu.BankruptcyPetitionPhysical
             deptorAccountDS.DeptorAccount.AddDeptorAccountRow(row);
             row.deptor_id = TargetManProc.deptor_id;
             row.account = accounts.account_number;
-            // The new account is active only when none of the debtor's stored accounts is active.
-            // Accounts added earlier in this same run are not seen, because ds holds only stored
-            // rows.
-            row.is_active = !ds.DeptorAccount.Cast<DeptorAccountDS.DeptorAccountRow>().Any(row1 => !row1.Isis_activeNull() && row1.is_active);
+            // The new account is active only when none of the debtor's stored accounts, nor any added
+            // earlier in this same run, is active.
+            row.is_active = !ds.DeptorAccount.Cast<DeptorAccountDS.DeptorAccountRow>().Any(row1 => !row1.Isis_activeNull() && row1.is_active)
+                && !deptorAccountDS.DeptorAccount.Cast<DeptorAccountDS.DeptorAccountRow>().Any(row1 => row1 != row && !row1.Isis_activeNull() && row1.is_active);
             row.account_form = accounts.type;
             row.account_type = 0;
             var tempDs = ContactBO.GetContactByNameByType(accounts.name, DBCommon.ContactType.Bank);
