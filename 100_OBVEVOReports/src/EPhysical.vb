@@ -96,5 +96,5 @@ Public Class EPhysical
     ''' Ids of this element's own attributes. The property above appends the passport and spouse
     ''' ids.
     ''' </summary>
-    Private ReadOnly _ownParamIdentities As Long() = {20, 552, 553, 554, 561, 559, 580, 615, 659, 673, 674, 694, 698, 750, 872}
+    Private ReadOnly _ownParamIdentities As Long() = {20, 552, 553, 554, 561, 889, 890, 559, 580, 615, 659, 673, 674, 694, 698, 750, 872}
 End Class
