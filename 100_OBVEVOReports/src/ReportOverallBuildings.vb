@@ -96,10 +96,7 @@ Public Class EProcedure
     <OfficeAddin.Action("Sep12", "Sep12", OfficeAddin.ActionTypes.Empty)>
     Private sep12 As Object
 
-    ''' <summary>
-    ''' Uses id 17, the same id as caseVerdictDefinitionDate above.
-    ''' </summary>
-    <AMAAttribute(17, "Дата_введения", "«__» _____ 20__ г.")>
+    <AMAAttribute(73, "Дата_введения", "«__» _____ 20__ г.")>
     <OfficeAddin.Action("Дата введения")>
     Protected BeginDate As Attribute
 
@@ -320,14 +317,15 @@ Public Class EProcedure
     End Sub
 
     ''' <summary>
-    ''' A new array is built on every read: own ids first, then court, publication and insurance
-    ''' ids. Duplicates across these lists are kept, not removed.
+    ''' A new array is built on every read: own ids first, then court, acting-manager, publication and
+    ''' insurance ids. Duplicates across these lists are kept, not removed.
     ''' </summary>
     Public Overloads Overrides ReadOnly Property ParamIdentities As Long()
         Get
             Dim list As New ArrayList
             list.AddRange(_ParamIdentities)
             list.AddRange(EProcedureCourt._ParamIdentities)
+            list.AddRange(EProcedureManagerType._ParamIdentities)
             list.AddRange(EPublication._ParamIdentities)
             list.AddRange(EProcedureInsurance._ParamIdentities)
             ' ToArray(GetType(Long)) throws InvalidCastException if any element is not a boxed
