@@ -43,7 +43,7 @@ Public Class OMGenerator
                 act_report = act_status.ActionStatus(0).document_body
             End If
         Else
-            If (Not act_status.ActionStatus(0).Isdocument_bodyNull()) Then
+            If act_status.ActionStatus.Count > 0 AndAlso Not act_status.ActionStatus(0).Isdocument_bodyNull() Then
                 act_report = act_status.ActionStatus(0).document_body
             Else
                 act_report = GenerateActionReport(manproc_id, action_id)
