@@ -33,10 +33,10 @@ public class PetitionImportTests : IDisposable
         "\"place_birth\":\"г. Тула\"}},\"Inventory\":{\"Data\":{\"Cash\":{\"Fund\":[{\"name\":\"Наличные рубли\",\"cost_sum\":\"1500.50\"," +
         "\"location_type\":\"0\",\"address\":{\"text\":\"г. Тула, ул. Ленина, 1\"},\"description\":\"\"}]}}}}";
 
-    Import Run(string inn)
+    Import Run(string inn, string petition = Petition)
     {
         var import = new Import();
-        import.RunImport(Petition.Replace("{0}", inn), _manProcId);
+        import.RunImport(petition.Replace("{0}", inn), _manProcId);
         ((Thread)typeof(ThreadProc).GetField("CurrentThread", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(import)).Join();
         return import;
     }
@@ -66,6 +66,16 @@ public class PetitionImportTests : IDisposable
         Run("770100000101");
 
         Assert.Equal(1500.50, Assert.Single(ItemListBO.GetListForKMAndIG(_manProcId).ItemList).item_sum);
+    }
+
+    [Fact]
+    public void PetitionShareWithNoLegalFormIsImported()
+    {
+        var import = Run("770100000101", "{\"Info\":{\"version\":\"1.1\"},\"Main\":{\"Profile\":{\"inn\":\"{0}\"}},\"Inventory\":{\"Data\":" +
+            "{\"Shares\":[{\"name\":\"Ромашка\",\"address\":{\"text\":\"г. Тула, ул. Ленина, 1\"}}]}}}");
+
+        Assert.Null(import.ImportException);
+        Assert.StartsWith("Доля в", Assert.Single(ItemListBO.GetListForKMAndIG(_manProcId).ItemList).name);
     }
 
     [Fact]
