@@ -178,7 +178,7 @@ namespace GARTARO.Data.CS.BackgroundTasks
                 {
                     // Reading stops when stopped, disconnected, at end of stream or on an empty
                     // line. Every exit path reaches the finally block, which disposes this manager
-                    // and clears Instance.
+                    // and clears Instance if it still holds this manager.
                     while (_isRunning && _pipeClient.IsConnected && !reader.EndOfStream)
                     {
                         var message = await reader.ReadLineAsync();
@@ -278,9 +278,11 @@ namespace GARTARO.Data.CS.BackgroundTasks
                 _pipeClient = null;
             }
 
-            // Clearing Instance allows DoStartBackgroundTasks to create a new manager later. The
-            // worker process itself is not terminated here.
-            Instance = null;
+            // Clearing Instance allows DoStartBackgroundTasks to create a new manager later. Only
+            // this manager clears it, so a manager started since then stays. The worker process
+            // itself is not terminated here.
+            if (Instance == this)
+                Instance = null;
         }
 
         public void Dispose()
