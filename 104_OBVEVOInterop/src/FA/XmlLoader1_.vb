@@ -346,9 +346,9 @@ Namespace OBVEVO.Interop.FA
             If results.Length > 1 AndAlso node.ParentNode IsNot Nothing Then
                 Dim result As KeyValuePair(Of String, CFactorInfo)
 
-                ' The parent element's name must itself be a key in the map, or First throws.
-                ' ChangeValues catches nothing, so this aborts the whole section in LoadValues.
-                Dim parentNode = nodesToFactors.First(Function(g) g.Key = node.ParentNode.Name)
+                ' A parent element whose name is not a key in the map matches no candidate, so
+                ' the first entry stays.
+                Dim parentNode = nodesToFactors.FirstOrDefault(Function(g) g.Key = node.ParentNode.Name)
                 For Each res In results
                     result = res
                     ' Four element names (ФинВлож, ЗаемСредств, ОценОбяз, ПрочОбяз) occur twice in
@@ -356,7 +356,7 @@ Namespace OBVEVO.Interop.FA
                     ' divided by 100 wins. This works only if each line's FCode value shares its
                     ' hundreds with the FCode value of its section total. If no candidate matches,
                     ' the first entry stays. If several match, the last one wins.
-                    If CInt(result.Value.Code) \ 100 = CInt(parentNode.Value.Code) \ 100 Then
+                    If parentNode.Key IsNot Nothing AndAlso CInt(result.Value.Code) \ 100 = CInt(parentNode.Value.Code) \ 100 Then
                         factorByNode = result
                     End If
                 Next
