@@ -523,8 +523,9 @@ namespace App.Claims
 
             var type = obj.GetType();
             // Simple types and collections are not converted to expandos and come back as null, so
-            // list-valued members are dropped from the merged result.
-            if (IsSimpleType(type) || typeof(System.Collections.IEnumerable).IsAssignableFrom(type))
+            // list-valued members are dropped from the merged result. A string-keyed dictionary is
+            // enumerable too, but goes on to the dictionary branch below.
+            if (IsSimpleType(type) || (typeof(System.Collections.IEnumerable).IsAssignableFrom(type) && !(obj is System.Collections.Generic.IDictionary<string, object>)))
                 return null;
 
             visited.Add(obj);
