@@ -61,20 +61,18 @@ namespace OBVEVO.Common.CS.DataMap
         }
 
         /// <summary>
-        /// The public fields start with the enum constants, so a match at index i stands for value
-        /// i. This returns value i - 1, and for the first constant that index is -1.
+        /// The value is read from the matching constant's own field, whatever the declaration
+        /// order.
         /// </summary>
         public static object GetValueByDescription(Type t, string description)
         {
             FieldInfo[] fi = t.GetFields();
-            int i = 0;
             foreach (FieldInfo info in fi)
             {
                 System.ComponentModel.DescriptionAttribute[] attributes = (System.ComponentModel.DescriptionAttribute[])
                     info.GetCustomAttributes(typeof(System.ComponentModel.DescriptionAttribute), false);
                 if (attributes.Length > 0 && attributes[0].Description == description)
-                    return Enum.GetValues(t).GetValue(i - 1);
-                i++;
+                    return info.GetValue(null);
             }
             return -1;
         }
