@@ -80,17 +80,26 @@ namespace App.Csv
 
         /// <summary>
         /// A start of n skips n lines before the first yielded record, since LinesPerRecord is set
-        /// to n + 1. Position is set back to the data start, but the reader's buffered data is left as it is.
+        /// to n + 1. Position is set back to the data start and the reader's buffered data is discarded.
         /// </summary>
         public IEnumerable Items(int start)
         {
             reader.BaseStream.Position = dataStart;
+            reader.DiscardBufferedData();
+            int linesPerRecord = LinesPerRecord;
             LinesPerRecord = start + 1;
-            foreach (List<string> item in ReadRecordLines())
+            try
             {
-                currentRecord = item;
-                yield return this;
-                currentRecord = null;
+                foreach (List<string> item in ReadRecordLines())
+                {
+                    currentRecord = item;
+                    yield return this;
+                    currentRecord = null;
+                }
+            }
+            finally
+            {
+                LinesPerRecord = linesPerRecord;
             }
         }
 
@@ -183,9 +192,9 @@ namespace App.Csv
             Quote = options.Quote;
             Delimiter = options.Delimiter;
             LinesPerRecord = 1;
-            // The first line is parsed here to serve as headers. An empty file gives a null line
+            // The first line is parsed here to serve as headers. An empty file gives an empty line
             // to Parse.
-            first_line_values_cache = Parse(reader.ReadLine());
+            first_line_values_cache = Parse(reader.ReadLine() ?? string.Empty);
             // Rewinds and drops the buffered text, so the next pass starts from the first line.
             reader.BaseStream.Position = dataStart;
             reader.DiscardBufferedData();
