@@ -195,7 +195,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
             LimiterString = properties.EndString;
             Delimiter = properties.Delimiter;
             StartWithLineNumber = 1;
-            m_headers = ParseLine(m_file.ReadLine());
+            m_headers = ParseLine(m_file.ReadLine() ?? string.Empty);
             
             // The reader buffers text ahead of the stream. Without the discard, later ReadLine
             // calls would return that buffered text instead of starting over after the byte order
