@@ -102,7 +102,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
             // Only the header line is read here. Rewinding the base stream alone is not enough,
             // because StreamReader has already buffered characters; DiscardBufferedData drops
             // them.
-            this.colheads = ReadLine(fi.ReadLine());
+            this.colheads = ReadLine(fi.ReadLine() ?? string.Empty);
             fi.BaseStream.Position = dataStart;
             fi.DiscardBufferedData();
 
