@@ -204,7 +204,15 @@ namespace OBVEVO.CaseBook.DataTransferForm
                 log.Error("Произошла ошибка при отключении загрузки информации с ИС Bankro.TECH.", ex);
                 // The connection may fail before a transaction exists, hence the null-conditional
                 // call.
-                transaction?.Rollback();
+                try
+                {
+                    transaction?.Rollback();
+                }
+                catch (Exception rollbackEx)
+                {
+                    // The connection is already disposed here, which ends the open transaction.
+                    log.Warn(rollbackEx.Message, rollbackEx);
+                }
                 worker.ReportProgress(0, "Ошибка: \"" + ex.Message + "\".");
                 e.Result = false;
             }
