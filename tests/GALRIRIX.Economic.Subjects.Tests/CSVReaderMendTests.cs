@@ -30,5 +30,19 @@ namespace GALRIRIX.Economic.Subjects.Tests
             }
             finally { File.Delete(file); }
         }
+
+        [Fact]
+        public void EmptyFileOpensWithNoColumns()
+        {
+            string file = Path.GetTempFileName();
+            try
+            {
+                using (var reader = new CSVReader(file, new CSVProperties { Delimiter = ';', EndString = '"', Encoding = "utf-8" }))
+                {
+                    Assert.Empty(reader.GetColumnNames());
+                }
+            }
+            finally { File.Delete(file); }
+        }
     }
 }
