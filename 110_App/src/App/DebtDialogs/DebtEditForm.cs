@@ -494,15 +494,16 @@ namespace App.DebtDialogs
             // параметры async вызова
             var args = (LoadResult)e.Argument;
 
-            // получаем данные аналитики
-            AnalyticsClient analyticsClient = new AnalyticsClient(AppConfig.Current().AnalyticsUrl(), StringTable.DefaultText(),
-              contextTitle, null);
-
-            // The last stored analytics are the default result; they are replaced only by the
-            // fresh request below.
-            DebtAnalyticData returnAnalytics = analyticsClient.ReadLastSequence();
+            DebtAnalyticData returnAnalytics = null;
             try
             {
+                // получаем данные аналитики
+                AnalyticsClient analyticsClient = new AnalyticsClient(AppConfig.Current().AnalyticsUrl(), StringTable.DefaultText(),
+                  contextTitle, null);
+
+                // The last stored analytics are the default result; they are replaced only by the
+                // fresh request below.
+                returnAnalytics = analyticsClient.ReadLastSequence();
                 string strDebtId = args.Data;
 
                 // Cancellation is checked between steps so a closing form stops the work early. A
@@ -653,7 +654,7 @@ namespace App.DebtDialogs
             data.GetContactInfo().SetWebsite(debtRow.Notes);
             data.GetContactInfo().SetFax(debtRow.Address);
             data.SetRateInfo(new RateInfo());
-            data.GetRateInfo().SetRate(new double?(debtRow.Balance));
+            data.GetRateInfo().SetRate(new double?(!debtRow.IsBalanceNull() ? debtRow.Balance : 0d));
             data.GetRateInfo().SetCurrency(!debtRow.IsCreatedDateNull() ? debtRow.CreatedDate.ToShortDateString() : StringTable.DefaultText());
             data.SetAccountNumber(!debtRow.IsPhoneNull() ? debtRow.Phone : StringTable.DefaultText());
             data.SetReferralCode(!debtRow.IsEmailNull() ? debtRow.Email : StringTable.DefaultText());
@@ -1069,10 +1070,14 @@ namespace App.DebtDialogs
                 // Title is always cleared on save.
                 debtDataRow.SetTitleNull();
 
-                // IsRecurring is written only when at least one recipient is selected.
+                // IsRecurring holds the selected recipients and is emptied when none are selected.
                 if (data.GetExposureRecipients().SelectedPro != null && data.GetExposureRecipients().SelectedPro.Count > 0)
                 {
                     debtDataRow.IsRecurring = JsonConvert.SerializeObject(data.GetExposureRecipients().SelectedPro);
+                }
+                else
+                {
+                    debtDataRow.IsRecurring = string.Empty;
                 }
 
                 GARTARO.Domain.BiddingItemStages stage = GARTARO.Domain.BiddingItemStagesExtensions.GetByName(data.GetNotes());
@@ -1096,9 +1101,10 @@ namespace App.DebtDialogs
             }
             catch (Exception ex)
             {
-                // On any failure the form stays open with its current state and only the message
-                // is logged.
+                // On any failure the form stays open with its current state, and the message is
+                // logged and shown.
                 Log.ErrorFormat(StringTable.SaveErrorLog(), ex.Message);
+                MessageDisplay.ShowInformation(this, ex.Message);
             }
         }
 
