@@ -181,8 +181,8 @@ namespace GARTARO.Data.CS.DebtorWorkers.DAO
         }
 
         /// <summary>
-        /// Only bool, string and Guid values are added. Values of any other type, and null values,
-        /// are skipped without notice.
+        /// Bool, string and Guid values get an explicit type; null becomes DBNull and every other
+        /// type is left for the provider to infer.
         /// </summary>
         protected void AddParams(IDbCommand cmd, Dictionary<string, object> parameters)
         {
@@ -197,15 +197,20 @@ namespace GARTARO.Data.CS.DebtorWorkers.DAO
                 {
                     cmd.Parameters.Add(CreateParameter(cmd, param.Key, DbType.Boolean, param.Value));
                 }
-
-                if (param.Value is string)
+                else if (param.Value is string)
                 {
                     cmd.Parameters.Add(CreateParameter(cmd, param.Key, DbType.String, param.Value));
                 }
-
-                if (param.Value is Guid)
+                else if (param.Value is Guid)
                 {
                     cmd.Parameters.Add(CreateParameter(cmd, param.Key, DbType.Guid, param.Value));
+                }
+                else
+                {
+                    var parameter = cmd.CreateParameter();
+                    parameter.ParameterName = param.Key;
+                    parameter.Value = param.Value ?? DBNull.Value;
+                    cmd.Parameters.Add(parameter);
                 }
             }
         }
