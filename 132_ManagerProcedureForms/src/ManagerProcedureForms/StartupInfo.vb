@@ -227,10 +227,12 @@ Namespace ManagerProcedureForms
     End Sub
 
     Public Sub Save()
+      Dim text As String = ToString()
+      If String.IsNullOrEmpty(text) Then Return
       Dim writer As StreamWriter = File.CreateText(StorageFileName)
       Dim encryptor As New LicenseEncryptor(CipherAlgorithm.TripleDes)
       encryptor.IV = Encoding.UTF8.GetBytes(InitializationVector)
-      writer.Write(Convert.ToBase64String(encryptor.Encrypt(Encoding.UTF8.GetBytes(ToString()), Encoding.UTF8.GetBytes(Key))))
+      writer.Write(Convert.ToBase64String(encryptor.Encrypt(Encoding.UTF8.GetBytes(text), Encoding.UTF8.GetBytes(Key))))
       writer.Flush()
       writer.Close()
     End Sub
