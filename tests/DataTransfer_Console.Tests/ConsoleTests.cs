@@ -59,4 +59,19 @@ public class ConsoleTests
 
         Assert.Equal(html, AmaCore.ZipHelper.Decompress(AmaCore.ZipHelper.Compress(html)));
     }
+
+    // A view bound to Items shows a filter's result only when the change names Items.
+    [Fact]
+    public void FilterTellsTheBoundViewThatItemsChanged()
+    {
+        var view = new App.Data5.SearchableCollection<System.Collections.Generic.KeyValuePair<string, string>>(
+            new System.Collections.Generic.Dictionary<string, string> { ["1"] = "Москва", ["2"] = "Тула" }, "Value");
+        var changed = new System.Collections.Generic.List<string>();
+        view.PropertyChanged += (sender, e) => changed.Add(e.PropertyName);
+
+        view.FilterText = "тул";
+
+        Assert.Contains("Items", changed);
+        Assert.Equal("Тула", Assert.Single(view.Items).Value);
+    }
 }
