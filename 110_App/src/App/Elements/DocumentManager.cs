@@ -56,55 +56,64 @@ namespace App.Elements
 			CultureInfo cur = Thread.CurrentThread.CurrentCulture;
 			//подмена текущей культуры потока на время работы с документом
 			Thread.CurrentThread.CurrentCulture = new CultureInfo(StringTable.CultureName());
-
-			//открытие документа
-			Document = Application.Workbooks.Open(
-				fileFullName, 
-				Missing, Missing, Missing, Missing, Missing, Missing, 
-				Missing, Missing, Missing, Missing, Missing, Missing
-				);
-			
-			object curDocName = tempPath!=String.Empty ? tempPath : XmlReport.CreateTempPath(StringTable.TempFileName(), StringTable.TempFileName());
-			object fileFormat = XlFileFormat.FormatMinus4143Alt;
-
-			//Сохранение документа с изменением его формата
-			((Document2)Document).SaveAs(curDocName, fileFormat, 
-				Missing, Missing, Missing, 
-				Missing, XlSaveAsAccessMode.xlNoChange, Missing, 
-				Missing, Missing, Missing
-				);
-			
-			//закрывает документ
-			Application.Workbooks.Close();
-
-			//При необходимости создает новый документ на основе сохраненной копии
-			if (CreateNew==true)
+			try
 			{
-				// Add with a file path creates an unsaved workbook based on that file rather than
-				// opening it, so the copy on disk is no longer needed and can be deleted right
-				// below.
-				Document = Application.Workbooks.Add(curDocName);
-				//удаление временного файла
-				if (tempPath==String.Empty)
-				{
-					File.Delete(curDocName.ToString());
-				}
+				//открытие документа
+				Document = Application.Workbooks.Open(
+					fileFullName, 
+					Missing, Missing, Missing, Missing, Missing, Missing, 
+					Missing, Missing, Missing, Missing, Missing, Missing
+					);
+			
+				object curDocName = tempPath!=String.Empty ? tempPath : XmlReport.CreateTempPath(StringTable.TempFileName(), StringTable.TempFileName());
+				object fileFormat = XlFileFormat.FormatMinus4143Alt;
 
-				//загоняет в свойство документа имя его шаблона 
-				Application.TemplateVariable.Value=FileTemplateTitle;
-				// Marking the new workbook as unsaved makes Excel prompt the user before closing
-				// it, so the filled-in data is not silently lost.
-				Document.Saved=false;
-				Application.Visible=true;
+				//Сохранение документа с изменением его формата
+				((Document2)Document).SaveAs(curDocName, fileFormat, 
+					Missing, Missing, Missing, 
+					Missing, XlSaveAsAccessMode.xlNoChange, Missing, 
+					Missing, Missing, Missing
+					);
+			
+				//закрывает документ
+				Application.Workbooks.Close();
+
+				//При необходимости создает новый документ на основе сохраненной копии
+				if (CreateNew==true)
+				{
+					// Add with a file path creates an unsaved workbook based on that file rather than
+					// opening it, so the copy on disk is no longer needed and can be deleted right
+					// below.
+					Document = Application.Workbooks.Add(curDocName);
+					//удаление временного файла
+					if (tempPath==String.Empty)
+					{
+						File.Delete(curDocName.ToString());
+					}
+
+					//загоняет в свойство документа имя его шаблона 
+					Application.TemplateVariable.Value=FileTemplateTitle;
+					// Marking the new workbook as unsaved makes Excel prompt the user before closing
+					// it, so the filled-in data is not silently lost.
+					Document.Saved=false;
+					Application.Visible=true;
+				}
+				else
+				{
+					Clear();
+				}
 			}
-			else
+			catch
 			{
 				Clear();
+				throw;
 			}
-			// The culture is restored only on this path; if Open or SaveAs throws, the thread
-			// keeps the temporary culture and the application object is not released.
-			Thread.CurrentThread.CurrentCulture = cur;
-			PreClose();
+			finally
+			{
+				// The culture is restored and the application object is released on every path.
+				Thread.CurrentThread.CurrentCulture = cur;
+				PreClose();
+			}
 		}
 		
 		/// <summary>
