@@ -87,8 +87,7 @@ namespace App.DebtorData2
             {
                 // The default period is applied only when dateFrom is null, and then dateTo is
                 // replaced as well. For example, in a 31-day month the range is day 1 to day 31 at
-                // midnight. A caller passing dateFrom also has to pass dateTo, because the second
-                // query reads dateTo.Value.
+                // midnight. A dateFrom passed without dateTo leaves the period open at its end.
                 if (dateFrom == null)
                 {
                     var now = DateTime.Now;
@@ -178,7 +177,7 @@ namespace App.DebtorData2
                     DbAdapterHelper.AddParameter(command, "@date1", dateFrom.Value, DbType.Date);
                     DbAdapterHelper.AddParameter(command, "@date2", dateFrom.Value, DbType.Date);
                     DbAdapterHelper.AddParameter(command, "@date3", dateFrom.Value, DbType.Date);
-                    DbAdapterHelper.AddParameter(command, "@date4", dateTo.Value, DbType.Date);
+                    DbAdapterHelper.AddParameter(command, "@date4", dateTo ?? DateTime.MaxValue.Date, DbType.Date);
 
                     if (managerId != null)
                     {
