@@ -41,7 +41,7 @@ Friend MustInherit Class TransactionBase
 
     ''' <summary>
     ''' Errors are shown in an error box and not rethrown, so the caller gets no failure signal.
-    ''' After a failure, _transaction stays set.
+    ''' After a failure, the transaction is rolled back and _transaction is cleared.
     ''' </summary>
     Public Sub Commit() Implements CS.BLL.ITransaction.Commit
         Try
@@ -52,6 +52,12 @@ Friend MustInherit Class TransactionBase
             If (Not _transaction Is Nothing AndAlso Not _transaction.Connection Is Nothing) Then _transaction.Commit()
             _transaction = Nothing
         Catch ex As Exception
+            Try
+                If (Not _transaction Is Nothing AndAlso Not _transaction.Connection Is Nothing) Then _transaction.Rollback()
+            Catch rollbackEx As Exception
+                _Log.Error(rollbackEx.Message, rollbackEx)
+            End Try
+            _transaction = Nothing
             Alert.ShowErrorBox(ex, Nothing)
         End Try
 
