@@ -67,9 +67,9 @@ namespace App.DocumentScanning {
                 scale = graphics.DpiX / defaultDpi;
             }
 
-            // At 96 DPI the ratio is exactly 1, so nothing is rescaled; at 144 DPI every control
-            // grows by 1.5.
-            if (scale == 1f) {
+            // Nothing is rescaled at 96 DPI (ratio 1) or when font autoscaling has already scaled
+            // the form; otherwise at 144 DPI every control grows by 1.5.
+            if (scale == 1f || this.AutoScaleMode == System.Windows.Forms.AutoScaleMode.Font) {
                 return;
             }
 
