@@ -79,25 +79,25 @@ namespace Reports2
 					group row by row.ContactId).ToList();
 				foreach (IList<CreditorRegistryDataSet.CreditorRegistryRow> item in source)
 				{
-					// The period suffix is only possible when num equals source.Count, and num
-					// starts at zero and counts groups already added, so across all three loops it
-					// holds only when an earlier loop left num at exactly this list's size before
-					// it starts.
-					AddGroupedEntry(procedure, item, ref totalClaims, ref totalPaid, entries, StringTable.FirstGroupTitle(), source.Count == num && (RecordHelper.IsGuidOfType(ownershipId, RecordHelper.OwnershipType2.Individual) || RecordHelper.IsGuidOfType(ownershipId, RecordHelper.OwnershipType2.Common)), reportDate);
+					// num restarts at zero for each of the three loops, so the period suffix goes
+					// only to the last group of each loop.
+					AddGroupedEntry(procedure, item, ref totalClaims, ref totalPaid, entries, StringTable.FirstGroupTitle(), source.Count == num + 1 && (RecordHelper.IsGuidOfType(ownershipId, RecordHelper.OwnershipType2.Individual) || RecordHelper.IsGuidOfType(ownershipId, RecordHelper.OwnershipType2.Common)), reportDate);
 					num++;
 				}
+				num = 0;
 				var source2 = (from row in table.Where((CreditorRegistryDataSet.CreditorRegistryRow candidate) => candidate.IsActive && !candidate.IsReferenceNull() && candidate.StatusCode == 11 && Regex.IsMatch(candidate.Title2, secondPattern, RegexOptions.IgnoreCase))
 					group row by row.ContactId).ToList();
 				foreach (IList<CreditorRegistryDataSet.CreditorRegistryRow> item2 in source2)
 				{
-					AddGroupedEntry(procedure, item2, ref totalClaims, ref totalPaid, entries, StringTable.SecondGroupTitle(), source2.Count == num, reportDate);
+					AddGroupedEntry(procedure, item2, ref totalClaims, ref totalPaid, entries, StringTable.SecondGroupTitle(), source2.Count == num + 1, reportDate);
 					num++;
 				}
+				num = 0;
 				var source3 = (from row in table.Where((CreditorRegistryDataSet.CreditorRegistryRow candidate) => candidate.IsActive && !candidate.IsReferenceNull() && candidate.StatusCode == 11 && Regex.IsMatch(candidate.Title2, thirdPattern, RegexOptions.IgnoreCase))
 					group row by row.ContactId).ToList();
 				foreach (IList<CreditorRegistryDataSet.CreditorRegistryRow> item3 in source3)
 				{
-					AddGroupedEntry(procedure, item3, ref totalClaims, ref totalPaid, entries, StringTable.ThirdGroupTitle(), source3.Count == num, reportDate);
+					AddGroupedEntry(procedure, item3, ref totalClaims, ref totalPaid, entries, StringTable.ThirdGroupTitle(), source3.Count == num + 1, reportDate);
 					num++;
 				}
 				// Rows consumed by the three pattern groups are excluded here. What is returned is
