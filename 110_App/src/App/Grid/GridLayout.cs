@@ -173,7 +173,7 @@ namespace App.Grid
 		private void LoadColumns()
 		{
 			lColumns = new ArrayList();
-			System.Data.DataRow[] rows = lDataFilters.Select(StringTable.ColumnsOfLayoutFilter() + this.Key + StringTable.FilterEnd());
+			System.Data.DataRow[] rows = lDataFilters.Select(StringTable.ColumnsOfLayoutFilter() + this.Key.Replace("'", "''") + StringTable.FilterEnd());
 			if(rows == null)
 			{
 				return;
@@ -202,7 +202,7 @@ namespace App.Grid
 
 		public GridRowProxy FindColumn(string aFieldName)
 		{
-			System.Data.DataRow[] rows = lDataFilters.Select(StringTable.ColumnByNameFilter() + aFieldName + StringTable.ColumnLayoutFilterPart() + this.Key + StringTable.FilterEnd());
+			System.Data.DataRow[] rows = lDataFilters.Select(StringTable.ColumnByNameFilter() + aFieldName + StringTable.ColumnLayoutFilterPart() + this.Key.Replace("'", "''") + StringTable.FilterEnd());
 			if(rows.Length != 0)
 			{
 				return new GridRowProxy((StoreDataSet.GridColumnRow)rows[0]);
