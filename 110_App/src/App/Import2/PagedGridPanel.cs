@@ -825,7 +825,7 @@ namespace App.Import2 {
             grid.EndInit();
             rowNumberUpDown.Minimum = 1;
             rowNumberUpDown.Maximum = rows.Count;
-            rowNumberUpDown.Value = 1;
+            rowNumberUpDown.Value = rowNumberUpDown.Minimum;
 
             ApplyFilter();
             grid.Refresh();
