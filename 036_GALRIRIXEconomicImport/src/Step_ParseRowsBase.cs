@@ -956,7 +956,7 @@ namespace GALRIRIX.Economic.Import
 			// After the full reload the spinner counts rows from 1 rather than by source line.
 			this.txtRowNumber.Minimum = 1;
 			this.txtRowNumber.Maximum = this.subj_list.Count;
-			this.txtRowNumber.Value = 1;
+			this.txtRowNumber.Value = this.txtRowNumber.Minimum;
 
 			this.ApproveAll();
 			this.grid.Refresh();
