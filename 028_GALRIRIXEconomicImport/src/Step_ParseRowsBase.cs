@@ -820,7 +820,7 @@ namespace GALRIRIX.Economic.Import
             // lines.
             this.txtRowNumber.Minimum = Decimal.One;
             this.txtRowNumber.Maximum = (Decimal) this.previewRows.Count;
-            this.txtRowNumber.Value = Decimal.One;
+            this.txtRowNumber.Value = this.txtRowNumber.Minimum;
             int num = this.ApproveAll();
             this.grid.Refresh();
             if (typeof (IStepAssembly).IsAssignableFrom(this.pnl.Parent.GetType()))
