@@ -984,7 +984,7 @@ namespace GARTARO.Data.CS.Maintenance
             psi.UseShellExecute = false;
             psi.CreateNoWindow = showingWindow;
             psi.LoadUserProfile = true;
-            psi.RedirectStandardOutput = true;
+            psi.RedirectStandardOutput = showingWindow;
             psi.RedirectStandardInput = true;
 
             Process repairUtilProcess;
