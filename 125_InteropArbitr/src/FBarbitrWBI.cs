@@ -178,7 +178,7 @@ namespace Interop.Arbitr
                 }
             }
             Delegate @delegate = ActionRulesFuncs.Instance.GetParamByName(this.Name).value as Delegate;
-            return @delegate.Method.Invoke(null, this.RuleParams.Select(b => b.value).ToArray<object>());
+            return @delegate.DynamicInvoke(this.RuleParams.Select(b => b.value).ToArray<object>());
         }
     }
 
