@@ -51,9 +51,14 @@ namespace App.Procedures
 				Offset = 0
 			};
 
-			if (deposits == null)
+			List<ProcedureDepositInfoModel> currentDeposits;
+			lock (syncRoot)
 			{
-				this.LoadDeposits();
+				if (deposits == null)
+				{
+					this.LoadDeposits();
+				}
+				currentDeposits = deposits;
 			}
 
 			// Negative paging values are clamped to zero and written back into the caller's query.
@@ -71,13 +76,13 @@ namespace App.Procedures
 			// Case-insensitive substring match; an empty filter keeps every row.
 			if (!string.IsNullOrEmpty(query.ProcedureNameFilter))
 			{
-				enumerable = from eColumn in deposits
+				enumerable = from eColumn in currentDeposits
 							 where eColumn.ProcedureName.IndexOf(query.ProcedureNameFilter, StringComparison.OrdinalIgnoreCase) != -1
 							 select eColumn;
 			}
 			else
 			{
-				enumerable = deposits;
+				enumerable = currentDeposits;
 			}
 
 			if (!query.ShowIsReceivedAlsoFilter)
@@ -133,15 +138,19 @@ namespace App.Procedures
 		/// <param name="info">сведения о деньгах на депозите</param>
 		public void UpdateDepositInfo(Guid id, InfoAboutDeposit info)
 		{
-			// This changes only the in-memory row, not the database.
-			if (depositsById.ContainsKey(id))
+			// This changes only the in-memory row, not the database; before the first load it
+			// does nothing.
+			lock (syncRoot)
 			{
-				ProcedureDepositInfoModel value = null;
-				depositsById.TryGetValue(id, out value);
-				if (value != null)
+				if (depositsById != null && depositsById.ContainsKey(id))
 				{
-					value.SumOnDeposit = info.TransferredToDeposit;
-					value.IsReceived = info.IsReceived;
+					ProcedureDepositInfoModel value = null;
+					depositsById.TryGetValue(id, out value);
+					if (value != null)
+					{
+						value.SumOnDeposit = info.TransferredToDeposit;
+						value.IsReceived = info.IsReceived;
+					}
 				}
 			}
 		}
