@@ -272,7 +272,12 @@ Public Class FormImportProcedure
     ''' </summary>
     Private Sub OpenDialog_FileOk(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles OpenDialog.FileOk
         TextBoxPath.Text = OpenDialog.FileName
-        SectionInExportFile(TextBoxPath.Text)
+        Try
+            SectionInExportFile(TextBoxPath.Text)
+        Catch ex As System.Xml.XmlException
+            ' A file that cannot be parsed is refused, and the dialog stays open for another choice.
+            e.Cancel = True
+        End Try
     End Sub
 
     ''' <summary>
