@@ -205,6 +205,8 @@ namespace App.Storage
                 ProjectData.SetProjectError(ex);
                 Exception lEx = ex;
                 Cursor = Cursors.Default;
+                mCryptoProcessor = null;
+                ShowStep(0);
                 MessageDisplay.ShowWarning(this, lEx.Message);
                 ProjectData.ClearProjectError();
                 return;
