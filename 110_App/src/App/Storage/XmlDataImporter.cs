@@ -1157,7 +1157,7 @@ namespace App.Storage
                 }
             }
 
-            if (flags.FlagFour())
+            if (flags.FlagFour() || flags.FlagThree())
             {
                 foreach (App.Messages.J.RequisiteRow requisite in data.DocumentData().A)
                 {
@@ -1235,6 +1235,10 @@ namespace App.Storage
                             {
                                 itemRow.I = registryRow.Identifier;
                             }
+                        }
+                        else
+                        {
+                            itemRow.aS();
                         }
                     }
                     if (!itemRow.ax())
@@ -1415,13 +1419,14 @@ namespace App.Storage
 
             // Debt rows are kept only when both their item and registry row were imported, and
             // only while the claim is active.
-            if (flags.FlagSix() && flags.FlagThree() && ClaimLinkService.IsClaimActive(procedure.a, null))
+            if (flags.FlagSix() && flags.FlagThree())
             {
+                bool claimActive = ClaimLinkService.IsClaimActive(procedure.a, null);
                 foreach (ReferenceDataSet.DebtRow debtRow in data.ReferenceData().A.ToArray())
                 {
                     DebtAccount.ItemListRow itemRow = data.ManagerData().A.FirstOrDefault(item => item.ac == debtRow.A);
                     CreditorRegistryDataSet.CreditorRegistryRow registryRow = data.CreditorData().a.FirstOrDefault(item => item.OwnerId2 == debtRow.a);
-                    if (itemRow == null || registryRow == null)
+                    if (!claimActive || itemRow == null || registryRow == null)
                     {
                         debtRow.Delete();
                     }
