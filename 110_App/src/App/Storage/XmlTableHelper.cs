@@ -273,7 +273,7 @@ namespace App.Storage
 			while (i < text.Length)
 			{
 				char c = text[i];
-				if (!char.IsControl(c) || char.IsWhiteSpace(c))
+				if (!char.IsControl(c) || (char.IsWhiteSpace(c) && XmlConvert.IsXmlChar(c)))
 				{
 					stringBuilder.Append(c);
 				}
@@ -370,9 +370,16 @@ namespace App.Storage
 						}
 						list.Remove(dataColumn);
 					}
-					// Skip moves past the rest of the current column element, including any
-					// unknown element, so the next Read lands on the following sibling.
-					reader.Skip();
+					// Skip moves past the rest of a matched column element; an unknown element is
+					// read through to its end tag, so the next Read lands on the following sibling.
+					if (dataColumn != null)
+					{
+						reader.Skip();
+					}
+					else
+					{
+						reader.ReadSubtree().Close();
+					}
 				}
 			}
 		}
@@ -422,7 +429,14 @@ namespace App.Storage
 						}
 						list.Remove(dataColumn);
 					}
-					reader.Skip();
+					if (dataColumn != null)
+					{
+						reader.Skip();
+					}
+					else
+					{
+						reader.ReadSubtree().Close();
+					}
 				}
 			}
 		}
