@@ -127,7 +127,7 @@ namespace App.Storage
                 // Reached only when no entry has the given name.
                 input.Close();
 
-                return input.GetBuffer();
+                return input.ToArray();
             }
             catch (Exception ex)
             {
