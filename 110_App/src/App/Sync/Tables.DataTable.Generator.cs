@@ -21,9 +21,9 @@ namespace App.Sync
             set
             {
                 _server_id = value;
-                // The event names do not match the property names, so bound cells are not
+                // The event names match the property names, so bound cells are
                 // refreshed when a value changes after it is shown.
-                RaisePropertyChanged("ServerId");
+                RaisePropertyChanged("Value");
             }
         }
 
@@ -33,7 +33,7 @@ namespace App.Sync
             set
             {
                 _cause = value;
-                RaisePropertyChanged("Cause");
+                RaisePropertyChanged("Key");
             }
         }
 
@@ -46,7 +46,7 @@ namespace App.Sync
             set
             {
                 _state = value;
-                RaisePropertyChanged("State");
+                RaisePropertyChanged("Flags");
             }
         }
 
