@@ -439,6 +439,7 @@ namespace App.Views2 {
                 holderNameComboBox.Text = entry.Title;// Наименование арендодателя
                 holderAddressPicker.ItemsListView().Text = entry.Description;// Адрес арендодателя
                 propertyLocationLabel.Text = position.ComposeSummaryLine(referenceTextBox.Text, claim.PostedDate, payeeTextBox.Text, entry.Title, entry.Description); // Местоположение залогового имущества
+                holderDetailsTextBox.Text = StringTable.ao();
                 holderFlagCheckBox.Checked = false;
                 queueLayout.Visible = false;
                 openRecordLinkLabel.Visible = true;
