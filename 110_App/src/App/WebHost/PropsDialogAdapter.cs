@@ -39,10 +39,10 @@ namespace App.WebHost
                 // returns the props passed in unchanged.
                 if (dlg.ShowDialog(parentWindow) == DialogResult.OK)
                 {
-                    // The callback sees the edited model before it is returned, and Model() is
-                    // called once for the callback and again for the return value.
-                    actionModify?.Invoke(form.Model());
-                    return form.Model();
+                    // The callback sees the edited model before it is returned, and Model is
+                    // read once for the callback and again for the return value.
+                    actionModify?.Invoke(form.Model);
+                    return form.Model;
                 }
             }
 
