@@ -199,7 +199,7 @@ namespace App.WebHost
             {
                 if (task.IsFaulted)
                 {
-                    this.Field.Write(StringTable.CIG(), new object[] { requestId.ToString(), task.Result });
+                    this.Field.Write(StringTable.CIG(), new object[] { requestId.ToString(), task.Exception.GetBaseException().Message });
                     return;
                 }
                 this.Field.Write(StringTable.CIg(), new object[] { requestId.ToString(), Newtonsoft.Json.JsonConvert.SerializeObject(task.Result) });
