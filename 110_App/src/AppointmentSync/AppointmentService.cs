@@ -561,8 +561,8 @@ namespace AppointmentSync
 		/// <summary>
 		/// Loads the day's tasks and fills in procedure data from every loaded booking. The day is
 		/// formatted straight into the select text, not passed as a parameter. Unlike
-		/// LoadAppointmentsInRange, every row's procedure is dereferenced here without a null
-		/// check.
+		/// LoadAppointmentsInRange, a task whose procedure is missing or not loaded is kept,
+		/// without procedure data.
 		/// </summary>
 		public static List<Appointment> LoadAppointmentsForDay(DateTime day, IDbTransaction transaction = null)
 		{
@@ -579,18 +579,22 @@ namespace AppointmentSync
 				adapter.DataAdapter.SelectCommand.CommandText += string.Format(StringTable.vS(), day);
 				adapter.DataAdapter.SelectCommand.Transaction = adapter.Transaction;
 				adapter.DataAdapter.Fill(appointments);
+				if (transaction == null)
+					adapter.Transaction.Commit();
 				if (appointments != null)
 				{
 					List<Appointment> list = new List<Appointment>();
 					foreach (AppointmentDataSet.AppointmentRow row in appointments.A)
 					{
-						ManagerProcedureDataSet.ManagerProcedureRow procedure = procedures.A.FirstOrDefault((ManagerProcedureDataSet.ManagerProcedureRow candidate) => candidate.IdentifierValue4 == row.B);
+						ManagerProcedureDataSet.ManagerProcedureRow procedure = row.o() ? null : procedures.A.FirstOrDefault((ManagerProcedureDataSet.ManagerProcedureRow candidate) => candidate.IdentifierValue4 == row.B);
 						Appointment appointment = new Appointment();
-						appointment.ManProcID = row.B;
+						if (!row.o())
+							appointment.ManProcID = row.B;
 						appointment.DebtorID = row.b;
 						appointment.Done = row.e;
 						appointment.Type = row.F;
-						appointment.ProcedureType = procedure.E;
+						if (procedure != null)
+							appointment.ProcedureType = procedure.E;
 						appointment.AppointmentDate = row.C;
 						appointment.ShortDescription = row.c;
 						appointment.Description = row.D;
@@ -605,7 +609,7 @@ namespace AppointmentSync
 						appointment.IsUnread = row.j;
 						appointment.Url = row.k;
 						appointment.Address = row.K;
-						appointment.Casenumber = procedure.G;
+						appointment.Casenumber = procedure != null ? procedure.G : string.Empty;
 						appointment.Histories = row.m;
 						appointment.AuthorID = row.a;
 						appointment.AssigneeId = row.N;
