@@ -55,7 +55,7 @@ namespace AppointmentSync
             {
                 ProjectData.SetProjectError(ex);
                 ah = ex;
-                af.Rollback();
+                af?.Rollback();
                 throw new DataAccessException(StringTable.vG(), ah);
             }
 
