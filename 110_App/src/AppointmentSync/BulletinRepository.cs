@@ -54,7 +54,10 @@ namespace AppointmentSync
                 // too, using whatever commands the adapter holds for them.
                 System.Data.DataTable changes = meetingDS.Bulletin.GetChanges(DataRowState.Added);
                 if (changes == null)
+                {
+                    dal.Transaction.Rollback();
                     return null;
+                }
                 meetingDS.Merge(changes);
                 dal.DataAdapter.Update(meetingDS);
                 // Only the first added row is returned, even when several new rows were saved.
@@ -585,10 +588,9 @@ namespace AppointmentSync
                     BulletinDataSet.CreditorMeetingRow target = matches[0];
                     foreach (BulletinDataSet.CreditorMeetingRow row in loaded.Bulletin)
                     {
-                        // MeetingDate is read here before the null check below. Reading a null
-                        // date from a typed row throws StrongTypingException, so the fallback to
-                        // BaseDate can only help the target row, and only if it were reached.
-                        if (DateTime.Compare(row.MeetingDate, target.MeetingDate) >= 0)
+                        // A missing meeting date on either row is compared as BaseDate, the same
+                        // value that is listed for it below.
+                        if (DateTime.Compare(row.IsMeetingDateNull() ? CommonHelpers.BaseDate() : row.MeetingDate, target.IsMeetingDateNull() ? CommonHelpers.BaseDate() : target.MeetingDate) >= 0)
                             break;
                         string text;
                         if (!row.IsMeetingDateNull())
