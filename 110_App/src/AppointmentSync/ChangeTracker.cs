@@ -291,7 +291,10 @@ namespace AppointmentSync
 			}
 			catch (Exception ex)
 			{
-				adapter.Transaction.Rollback();
+				if (adapter != null && adapter.Transaction != null)
+				{
+					adapter.Transaction.Rollback();
+				}
 				throw new DataAccessException(StringTable.tQ(), ex);
 			}
 		}
