@@ -239,10 +239,11 @@ namespace AppointmentSync
                     // загрузка данных
                     System.Data.IDataReader DbDataReader = DbCommand.ExecuteReader();
                     List<string> result = new List<string>();
+                    using (DbDataReader)
                     while (DbDataReader.Read())
                     {
                         object subjValue = DbDataReader["ons_subject_id"];
-                        Guid subjId = subjValue == null ? Guid.Empty : (Guid)subjValue;
+                        Guid subjId = subjValue == null || subjValue == DBNull.Value ? Guid.Empty : (Guid)subjValue;
                         string subjName = RecordHelper.GetAssetKindName(RecordHelper.FindAssetType(subjId, null));
                         result.Add(Convert.ToString(DbDataReader["record_number"])
                             + " "
@@ -296,7 +297,7 @@ namespace AppointmentSync
                         mc = Regex.Matches(logLine, patternDate);
                         if (mc.Count > 0)
                         {
-                            var mcDate = Regex.Matches(mc[0].Value, patternDateTime);
+                            var mcDate = Regex.Matches(logLine, patternDateTime);
                             if (mcDate.Count != 1) continue;
                             startControlDate = mcDate[0].Value;
                         }
