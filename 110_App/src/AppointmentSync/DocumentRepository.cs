@@ -91,16 +91,18 @@ namespace AppointmentSync
                 {
                     command.CommandText = query;
                     DbAdapterHelper.AddValueParameter(command, StringTable.LabelsOwnerParameter(), documentId);
-                    IDataReader reader = command.ExecuteReader();
-                    List<string> labels = new List<string>();
-                    while (reader.Read())
+                    using (IDataReader reader = command.ExecuteReader())
                     {
-                        Guid assetId = (Guid)(reader[StringTable.CachedString742()] ?? default(Guid));
-                        string kindName = RecordHelper.GetAssetKindName(RecordHelper.FindAssetType(assetId, null));
-                        object label = RuntimeHelpers.GetObjectValue(reader[StringTable.LabelTextColumn()]);
-                        labels.Add(Conversions.ToString(Operators.AddObject(Operators.AddObject(label, StringTable.LocalText487()), kindName)));
+                        List<string> labels = new List<string>();
+                        while (reader.Read())
+                        {
+                            Guid assetId = Information.IsDBNull(reader[StringTable.CachedString742()]) ? default(Guid) : (Guid)reader[StringTable.CachedString742()];
+                            string kindName = RecordHelper.GetAssetKindName(RecordHelper.FindAssetType(assetId, null));
+                            object label = RuntimeHelpers.GetObjectValue(reader[StringTable.LabelTextColumn()]);
+                            labels.Add(Conversions.ToString(Operators.AddObject(Operators.AddObject(label, StringTable.LocalText487()), kindName)));
+                        }
+                        return labels;
                     }
-                    return labels;
                 }
             }
             catch (Exception ex)
