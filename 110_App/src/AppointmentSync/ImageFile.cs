@@ -6,6 +6,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Imaging;
+using System.Globalization;
 using System.IO;
 using System.Runtime.InteropServices;
 
@@ -78,7 +79,8 @@ namespace AppointmentSync
                     // Known image extensions, plus the TS extension, count as Raster; every other
                     // extension counts as Vector.
                     string str = Path.GetExtension(fileName).Replace(StringTable.SeparatorMark(), StringTable.ExtensionFiller()).ToLower();
-                    if (Operators.CompareString(str, StringTable.TSExtensionWithPoint(), false) == 0 || Operators.CompareString(str, ImageFormat.Bmp.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Emf.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Exif.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Gif.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Icon.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Jpeg.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.MemoryBmp.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Png.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Wmf.ToString().ToLower(), false) == 0)
+                    if (Operators.CompareString(str, StringTable.TSExtensionWithPoint(), false) == 0 || Operators.CompareString(str, ImageFormat.Bmp.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Emf.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Exif.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Gif.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Icon.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Jpeg.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.MemoryBmp.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Png.ToString().ToLower(), false) == 0 || Operators.CompareString(str, ImageFormat.Wmf.ToString().ToLower(), false) == 0
+                        || Operators.CompareString(str, ImageFormat.Tiff.ToString().ToLower(), false) == 0 || Operators.CompareString(str, "jpg", false) == 0 || Operators.CompareString(str, "ico", false) == 0 || Operators.CompareString(str, "tif", false) == 0)
                     {
                         this.StoredFormat = ImageFile.FileFormat.Raster;
                         fileType = ImageFile.FileFormat.Raster;
@@ -129,10 +131,10 @@ namespace AppointmentSync
             string str = this.fileName;
             if (File.Exists(Path.Combine(targetDirectory, this.fileName)))
             {
-                // The short date text may contain path separators for some cultures, and only the
-                // time separators are replaced.
+                // The short date text may contain path separators for some cultures, so the date
+                // and time separators are replaced.
                 str = Path.GetFileNameWithoutExtension(this.fileName) + StringTable.NameSeparator()
-                    + DateAndTime.Now.ToShortDateString() + StringTable.NameSeparator() +
+                    + DateAndTime.Now.ToShortDateString().Replace(CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator, StringTable.SeparatorMark()) + StringTable.NameSeparator() +
                     DateAndTime.Now.ToLongTimeString().Replace(StringTable.TimeSeparator(), StringTable.SeparatorMark()) + Path.GetExtension(this.fileName);
             }
             File.Copy(this.FullPath, Path.Combine(targetDirectory, str));
@@ -152,10 +154,13 @@ namespace AppointmentSync
                 this.directory = Path.GetDirectoryName(path);
                 if (this.Format == ImageFile.FileFormat.Raster)
                 {
-                    fileStream = new FileStream(path, FileMode.Open);
-                    this.StoredPicture = Image.FromStream(fileStream);
-                    // The stream is closed right after loading, even though GDI+ can expect the
-                    // stream to stay open while the Image is used.
+                    fileStream = new FileStream(path, FileMode.Open, FileAccess.Read);
+                    MemoryStream memoryStream = new MemoryStream();
+                    fileStream.CopyTo(memoryStream);
+                    memoryStream.Position = 0;
+                    this.StoredPicture = Image.FromStream(memoryStream);
+                    // The file stream is closed right after loading; the Image keeps its own
+                    // in-memory copy open for as long as it is used.
                     fileStream.Close();
                 }
                 return;
