@@ -675,6 +675,7 @@ namespace AppointmentSync
                 // A failed lookup is shown to the user and cleared instead of being rethrown.
                 MessageDisplay.ShowExceptionMessage(e, null);
                 ProjectData.ClearProjectError();
+                return;
             }
             // Toggle rule: a mark that exists and is done is switched to not done. A missing mark,
             // or one that is not done, is switched to done.
