@@ -84,9 +84,9 @@ namespace AppointmentSync
                     int index = 0;
                     while (index <= num)
                     {
-                        // Unlike the row fallback, the raw text is parsed here without first
-                        // dropping non-digit characters.
-                        values[index] = ConversionHelper.ParseLeadingLong(values[index]).ToString();
+                        // As in the row fallback, every digit is kept and all else is dropped
+                        // before parsing.
+                        values[index] = ConversionHelper.ParseLeadingLong(new string(values[index].Where(char.IsDigit).ToArray<char>())).ToString();
                         index++;
                     }
                 }
