@@ -436,6 +436,7 @@ namespace AppointmentSync
                 // From here on the record and its links are committed. A failure in the template
                 // step below does not remove them.
                 iaaa.Commit();
+                iaaa = null;
 
                 // The record is read back so that its template id can be changed and saved as a
                 // modified row. UpdateChanges writes only rows marked Modified.
@@ -450,7 +451,7 @@ namespace AppointmentSync
             {
                 ProjectData.SetProjectError(iaa);
                 Exception ieee = iaa;
-                iaaa.Rollback();
+                iaaa?.Rollback();
                 throw new DataAccessException(StringTable.CreateLinkedRecordError(), ieee);
             }
         }
