@@ -156,7 +156,10 @@ namespace AppointmentSync
             {
                 ProjectData.SetProjectError(ex);
                 Exception af = ex;
-                ae.Transaction.Rollback();
+                if (ae != null && ae.Transaction != null)
+                {
+                    ae.Transaction.Rollback();
+                }
                 throw new DataAccessException(StringTable.vD(), af);
             }
         }
