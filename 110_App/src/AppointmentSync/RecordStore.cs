@@ -55,9 +55,8 @@ public class RecordStore
 			ProjectData.SetProjectError(ex);
 			Exception ex2 = ex;
 			// l is still null if the adapter constructor threw, and Transaction is null if
-			// BeginTransaction threw; either case raises a NullReferenceException here that
-			// replaces the original error.
-			l.Transaction.Rollback();
+			// BeginTransaction threw; in either case there is nothing to roll back.
+			l?.Transaction?.Rollback();
 			throw new DataAccessException(StringTable.InsertFailedMessage(), ex2);
 		}
 		return id;
@@ -73,14 +72,18 @@ public class RecordStore
 			l.DataAdapter.UpdateCommand.Transaction = l.Transaction;
 			// Only rows in the Modified state are sent; added or deleted rows in the same data set
 			// are left pending.
-			l.DataAdapter.Update(dataSet.GetChanges(DataRowState.Modified));
+			DataSet changes = dataSet.GetChanges(DataRowState.Modified);
+			if (!Information.IsNothing(changes))
+			{
+				l.DataAdapter.Update(changes);
+			}
 			l.Transaction.Commit();
 		}
 		catch (Exception ex)
 		{
 			ProjectData.SetProjectError(ex);
 			Exception ex2 = ex;
-			l.Transaction.Rollback();
+			l?.Transaction?.Rollback();
 			throw new DataAccessException(StringTable.UpdateFailedMessage(), ex2);
 		}
 	}
@@ -103,7 +106,7 @@ public class RecordStore
 		{
 			ProjectData.SetProjectError(ex);
 			Exception ex2 = ex;
-			l.Transaction.Rollback();
+			l?.Transaction?.Rollback();
 			throw new DataAccessException(StringTable.DeleteFailedMessage(), ex2);
 		}
 	}
@@ -178,7 +181,7 @@ public class RecordStore
 		{
 			ProjectData.SetProjectError(ex);
 			Exception ex2 = ex;
-			l.Transaction.Rollback();
+			l?.Transaction?.Rollback();
 			throw new DataAccessException(StringTable.SetValueFailedMessage(), ex2);
 		}
 	}
@@ -191,9 +194,9 @@ public class RecordStore
 	{
 		Log.WarnFormat(StringTable.ListNamesWarning(), typeof(RecordStore).Name);
 		IDbCommand cmd = null;
+		IDataReader reader = null;
 		try
 		{
-			IDataReader reader;
 			try
 			{
 				CardStateAdapter l = new CardStateAdapter(ref DbConnectionManager.Connection);
@@ -236,7 +239,8 @@ public class RecordStore
 		}
 		finally
 		{
-			// Only the command is disposed here; the reader is not closed in this method.
+			// The reader and then the command are disposed here.
+			reader?.Dispose();
 			cmd?.Dispose();
 		}
 	}
@@ -245,9 +249,9 @@ public class RecordStore
 	{
 		Log.WarnFormat(StringTable.ListNamesForWarning(), typeof(RecordStore).Name);
 		IDbCommand cmd = null;
+		IDataReader reader = null;
 		try
 		{
-			IDataReader reader;
 			try
 			{
 				CardStateAdapter l = new CardStateAdapter(ref DbConnectionManager.Connection);
@@ -289,6 +293,7 @@ public class RecordStore
 		}
 		finally
 		{
+			reader?.Dispose();
 			cmd?.Dispose();
 		}
 	}
