@@ -91,7 +91,7 @@ namespace AppointmentSync
 
 				// Only the pending changes are sent. Insert, update and delete all run in one
 				// transaction, so a failure rolls back the whole batch.
-				t.DataAdapter.Update(Data.GetChanges());
+				t.DataAdapter.Update(Data);
 
 				t.Transaction.Commit();
 			}
