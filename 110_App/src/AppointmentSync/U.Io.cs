@@ -57,9 +57,9 @@ namespace AppointmentSync
             {
                 ProjectData.SetProjectError(ex);
                 Exception exception1 = ex;
-                // If the adapter constructor threw, adapter is still null here and this line
-                // throws a NullReferenceException in place of the DataAccessException.
-                adapter.Transaction.Rollback();
+                // If the adapter constructor or BeginTransaction threw, there is nothing to roll back.
+                if (adapter != null && adapter.Transaction != null)
+                    adapter.Transaction.Rollback();
                 throw new DataAccessException(StringTable.DataTransferError(), exception1);
             }
         }
@@ -86,7 +86,8 @@ namespace AppointmentSync
             {
                 ProjectData.SetProjectError(ex);
                 Exception exception1 = ex;
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                    adapter.Transaction.Rollback();
                 throw new DataAccessException(StringTable.BeginDataUpdateProcess(), exception1);
             }
         }
@@ -114,7 +115,8 @@ namespace AppointmentSync
             {
                 ProjectData.SetProjectError(ex);
                 Exception exception1 = ex;
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                    adapter.Transaction.Rollback();
                 throw new DataAccessException(StringTable.BeginDataUpdateProcess(), exception1);
             }
         }
@@ -223,7 +225,8 @@ namespace AppointmentSync
             {
                 ProjectData.SetProjectError(ex);
                 Exception exception1 = ex;
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                    adapter.Transaction.Rollback();
                 throw new DataAccessException(StringTable.SessionDeleteError(), exception1);
             }
         }
@@ -340,9 +343,10 @@ namespace AppointmentSync
             {
                 ProjectData.SetProjectError(ex);
                 Exception exception1 = ex;
-                // If the adapter constructor threw, dbTransaction is still null and Rollback
-                // throws in place of the wrapped error.
-                dbTransaction.Rollback();
+                // If the adapter constructor threw, dbTransaction is still null and there is
+                // nothing to roll back.
+                if (dbTransaction != null)
+                    dbTransaction.Rollback();
                 throw new DataAccessException(StringTable.CloneRecordsError(), exception1);
             }
         }
