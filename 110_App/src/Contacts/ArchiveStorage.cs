@@ -45,8 +45,8 @@ namespace Contacts
             string path = _finder.GetDisplayNameById(id, transaction);
             if (!(string.IsNullOrEmpty(path)))
             {
-                // Returned without SanitizeName, unlike the fallback.
-                return path;
+                // Returned through SanitizeName, like the fallback.
+                return SanitizeName(path);
             }
             path = _finder.GetLabelByIdFromQuery(id, transaction);
             return SanitizeName(path);
