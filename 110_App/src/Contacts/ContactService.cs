@@ -114,21 +114,23 @@ namespace Contacts
                 {
                     // The page size 20 here must match the offset step below, or pages will
                     // overlap or skip items.
-                    url = string.Format(searchURL, this.baseUrl, StringTable.beB(), query, 20, offset, this.version)
+                    url = string.Format(searchURL, this.baseUrl, StringTable.beB(), EscapeValue(query), 20, offset, this.version)
                         + string.Format(criteriaURL
-                            , qc.Name
-                            , qc.Email
-                            , qc.Phone
-                            , qc.Company
-                            , qc.Inn
-                            , qc.Ogrn
-                            , qc.Okpo
-                            , qc.Region
-                            , qc.Site
-                            , qc.Comment
+                            , EscapeValue(qc.Name)
+                            , EscapeValue(qc.Email)
+                            , EscapeValue(qc.Phone)
+                            , EscapeValue(qc.Company)
+                            , EscapeValue(qc.Inn)
+                            , EscapeValue(qc.Ogrn)
+                            , EscapeValue(qc.Okpo)
+                            , EscapeValue(qc.Region)
+                            , EscapeValue(qc.Site)
+                            , EscapeValue(qc.Comment)
                         );
                     json = this.DownloadString(url);
                     queryContacts = this.serializer.Deserialize<SimpleRequest<QueryContacts>>(json);
+                    if (queryContacts == null || !queryContacts.status || queryContacts.data == null || queryContacts.data.items == null)
+                        throw new InvalidDataException();
                 }
                 catch (Exception ex)
                 {
@@ -266,6 +268,11 @@ namespace Contacts
             {
                 yield return i;
             }
+        }
+
+        private static string EscapeValue(object value)
+        {
+            return value == null ? string.Empty : Uri.EscapeDataString(value.ToString());
         }
 
         /// <summary>
