@@ -219,16 +219,16 @@ namespace Contacts
               offset,
               _appVersion),
               string.Format(programFormat,
-              api.Name,
-              api.Email,
-              api.Phone,
-              api.Company,
-              api.Inn,
-              api.Ogrn,
-              api.Okpo,
-              api.Region,
-              api.Site,
-              api.Comment
+              EscapeValue(api.Name),
+              EscapeValue(api.Email),
+              EscapeValue(api.Phone),
+              EscapeValue(api.Company),
+              EscapeValue(api.Inn),
+              EscapeValue(api.Ogrn),
+              EscapeValue(api.Okpo),
+              EscapeValue(api.Region),
+              EscapeValue(api.Site),
+              EscapeValue(api.Comment)
               ));
 
           // LastRequestUrl is set only after the download succeeds, so a failed request leaves the
@@ -278,7 +278,7 @@ namespace Contacts
     {
       // The 10 fills the format slot after the search text and is passed as a fixed number in the
       // query.
-      string query = string.Format(StringTable.cvq(), UserLogin, prefix, search, 10, _appVersion);
+      string query = string.Format(StringTable.cvq(), UserLogin, prefix, EscapeValue(search), 10, _appVersion);
 
       try
       {
@@ -301,6 +301,14 @@ namespace Contacts
         // handlers, with the original exception kept as inner.
         throw new Exception(StringTable.cvr(), ex);
       }
+    }
+
+    /// <summary>
+    /// Кодирование значения для адреса запроса
+    /// </summary>
+    private static string EscapeValue(object value)
+    {
+      return value == null ? string.Empty : Uri.EscapeDataString(value.ToString());
     }
 
     #endregion
