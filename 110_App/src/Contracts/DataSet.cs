@@ -294,6 +294,7 @@ namespace App.Csv
                 catch (Exception ex)
                 {
                     log.Error(StringTable.EntryReadError(), ex);
+                    continue;
                 }
                 this.AddEntry(entry);
                 this.OnItemAdded(entry);
