@@ -69,7 +69,7 @@ namespace DataAccess
 
                 var row = (ContactRow)addedRows.Rows[0];
 
-                if (session.Transaction != null) { session.Transaction.Commit(); }
+                if (transaction == null && session.Transaction != null) { session.Transaction.Commit(); }
 
                 return row.Id;
             }
@@ -78,7 +78,7 @@ namespace DataAccess
                 ProjectData.SetProjectError(ex);
                 Exception ex2 = ex;
 
-                if (session.Transaction != null) { session.Transaction.Rollback(); }
+                if (transaction == null && session.Transaction != null) { session.Transaction.Rollback(); }
 
                 throw new DataAccessException("Ошибка добалвения организации в БД", ex2);
             }
@@ -527,10 +527,7 @@ namespace DataAccess
                 StringBuilder query = new StringBuilder();
                 query.Append(" SELECT o.org_id orgid, o.org_statement orgstatement, o.org_short_statement orgshortstatement, o.org_oktmo orgoktmo, o.org_inn orginn, o.org_okato orgokato,");
                 query.Append(" o.org_okpo orgokpo, o.org_ogrn orgogrn, o.org_kpp orgkpp, o.org_fact_address orgfactaddress FROM edrsr.organizations o");
-                if ((DbConnectionManager.GetConnectionKind(session.Connection) == DbConnectionManager.ConnectionKind.OleDb))
-                {
-                    query.AppendFormat(" WHERE (o.org_statement ~* :txt_search_parameter OR o.org_short_statement ~* :txt_search_parameter OR o.org_oktmo ~* :txt_search_parameter OR o.org_inn ~* :txt_search_parameter LIMIT {0})", limit);
-                }
+                query.Append(" WHERE (o.org_statement ~* :txt_search_parameter OR o.org_short_statement ~* :txt_search_parameter OR o.org_oktmo ~* :txt_search_parameter OR o.org_inn ~* :txt_search_parameter)");
 
                 query.Append(" AND (org_ers_have=false) ");
                 query.Append(" AND o.org_state_id=");
@@ -551,12 +548,7 @@ namespace DataAccess
                 query.Append(" ORDER BY o.org_statement");
                 if ((unlimited == false))
                 {
-                    query.Append("&");
-                }
-
-                query.Append(" LIMIT");
-                if ((DbConnectionManager.GetConnectionKind(session.Connection) == DbConnectionManager.ConnectionKind.Npgsql))
-                {
+                    query.Append(" LIMIT");
                     query.AppendFormat(" {0}", limit);
                 }
 
@@ -902,7 +894,7 @@ namespace DataAccess
                 {
                     if ((ownerId != default(Guid)))
                     {
-                        filter = filter + " AND (" + rco_id_param;
+                        filter = filter + " SELECT org_id FROM edrsr.organizations WHERE org_rco_id=" + rco_id_param;
                     }
                 }
 
@@ -936,7 +928,7 @@ namespace DataAccess
                 {
                     if ((ownerId != default(Guid)))
                     {
-                        filter = filter + " AND (" + literal;
+                        filter = filter + " SELECT org_id FROM edrsr.organizations WHERE org_rco_id=" + literal;
                     }
                 }
 
@@ -984,7 +976,7 @@ namespace DataAccess
                     }
                 }
 
-                return FilterByName(LoadByFilter(filter, null), name, null);
+                return FilterByName(LoadByFilter(string.IsNullOrEmpty(filter) ? filter : " SELECT org_id FROM edrsr.organizations WHERE " + filter, null), name, null);
             }
             catch (Exception ex)
             {
@@ -1012,13 +1004,13 @@ namespace DataAccess
                 {
                     if ((filter.Length > 0))
                     {
-                        filter = filter + " ORDER BY o.org_statement LIMIT 2";
+                        filter = filter + " OR ";
                     }
 
                     filter = filter + string.Format(" (org_oktmo= :txt_nso) ", secondCode);
                 }
 
-                return LoadByFilter(filter, null);
+                return LoadByFilter(" SELECT org_id FROM edrsr.organizations WHERE " + filter, null);
             }
             catch (Exception ex)
             {
@@ -1197,7 +1189,7 @@ namespace DataAccess
                     }
                     else if ((filter.IndexOf("@@offset") > -1))
                     {
-                        filter = string.Format(" OFFSET {0}", new object[0]);
+                        filter = string.Format(" OFFSET {0}", DbSession.OwnerFilter());
                         DbAdapterHelper.AddValueParameter(session.DataAdapter.SelectCommand, "orgid", RecordHelper.ToDbValue(ownerId));
                     }
 
@@ -1222,7 +1214,7 @@ namespace DataAccess
                                 DbAdapterHelper.AddValueParameter(session.DataAdapter.SelectCommand, "org_id", RecordHelper.ToDbValue(orgId));
                             }
 
-                            DbAdapterHelper.AddValueParameter(session.DataAdapter.SelectCommand, "orgid", RecordHelper.ToDbValue(ownerId));
+                            DbAdapterHelper.AddValueParameter(session.DataAdapter.SelectCommand, "org_rco_id", RecordHelper.ToDbValue(ownerId));
                         }
                     }
 
@@ -1813,16 +1805,16 @@ namespace DataAccess
             string filter = string.Empty;
             for (int index = 0, loopTo = ids.Count - 1; index <= loopTo; index++)
             {
-                filter += string.Format(" numso_header_org_id = CAST({0} AS uuid) ", ToGuidSqlLiteral(ids[index]));
+                filter += string.Format(" {0} ", ToGuidSqlLiteral(ids[index]));
                 if ((index != ids.Count - 1))
                 {
-                    filter += " OR ";
+                    filter += ", ";
                 }
             }
 
             if ((string.Compare(filter, string.Empty, false) == 0))
             {
-                filter = string.Format(" numso_header_org_id = CAST({0} AS uuid) ", ToGuidSqlLiteral(Guid.Empty));
+                filter = string.Format(" {0} ", ToGuidSqlLiteral(Guid.Empty));
             }
 
             return LoadByFilter(filter, transaction);
@@ -1844,16 +1836,16 @@ namespace DataAccess
             string filter = string.Empty;
             for (int index = 0, loopTo = ids.Count - 1; index <= loopTo; index++)
             {
-                filter += string.Format(" numso_header_org_id = CAST({0} AS uuid) ", ToGuidSqlLiteral(ids[index]));
+                filter += string.Format(" {0} ", ToGuidSqlLiteral(ids[index]));
                 if ((index != ids.Count - 1))
                 {
-                    filter += " OR ";
+                    filter += ", ";
                 }
             }
 
             if ((string.Compare(filter, string.Empty, false) == 0))
             {
-                filter = string.Format(" numso_header_org_id = CAST({0} AS uuid) ", ToGuidSqlLiteral(Guid.Empty));
+                filter = string.Format(" {0} ", ToGuidSqlLiteral(Guid.Empty));
             }
 
             return LoadByFilter(filter, null);
