@@ -604,7 +604,12 @@ namespace DataAccess
 
                 // Inserts the added rows only after every item has been prepared, then runs the
                 // link update in the same transaction.
-                adapter.DataAdapter.Update(data.GetChanges(DataRowState.Added));
+                DataSet addedRows = data.GetChanges(DataRowState.Added);
+                if (addedRows != null)
+                {
+                    adapter.DataAdapter.Update(addedRows);
+                }
+
                 adapter.UpdateLinksCommand().ExecuteNonQuery();
                 if (transaction is null)
                 {
@@ -627,8 +632,8 @@ namespace DataAccess
         }
 
         /// <summary>
-        /// Saves in the same way as SaveChanges, but always commits and rolls back
-        /// adapter.Transaction, even when the caller supplied it.
+        /// Saves in the same way as SaveChanges. A transaction supplied by the caller is used
+        /// and left for the caller to commit or roll back.
         /// </summary>
         public static Guid SaveAndReturnId(CreditorRegistryDataSet data, string label = "", IDbTransaction transaction = null)
         {
@@ -655,14 +660,22 @@ namespace DataAccess
                 // Takes the first added registry row as the identifier to return. If there are no
                 // added rows, GetChanges returns null and this throws, which rolls the save back.
                 CreditorRegistryDataSet.CreditorRegistryRow row = (CreditorRegistryDataSet.CreditorRegistryRow)data.RegistryTable.GetChanges(DataRowState.Added).Rows[0];
-                adapter.Transaction.Commit();
+                if (transaction is null)
+                {
+                    adapter.Transaction.Commit();
+                }
+
                 return row.Identifier;
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
                 var sourceException = ex;
-                adapter.Transaction.Rollback();
+                if (transaction is null)
+                {
+                    adapter.Transaction?.Rollback();
+                }
+
                 throw new DataAccessException(StringTable.SaveChangesError(), sourceException);
             }
         }
