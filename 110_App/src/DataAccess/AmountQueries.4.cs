@@ -649,7 +649,9 @@ namespace DataAccess
                         }
                     }
 
-                    historyAdapter.DataAdapter.Update(ledger.GetChanges(DataRowState.Modified));
+                    DataSet ledgerChanges = ledger.GetChanges(DataRowState.Modified);
+                    if (ledgerChanges != null)
+                        historyAdapter.DataAdapter.Update(ledgerChanges);
                 }
 
                 CreditorRegistryDataSet accounts = new CreditorRegistryDataSet();
