@@ -723,7 +723,7 @@ namespace DataAccess
                     // The note is appended only if the signature does not already contain it, so
                     // repeating the call does not add it twice. A separator goes in front only
                     // when the signature already has text.
-                    if (!claimRow.Signature.Contains(note))
+                    if (string.IsNullOrEmpty(claimRow.Signature) || !claimRow.Signature.Contains(note))
                     {
                         if (!Information.IsDBNull(claimRow.Signature) && !string.IsNullOrEmpty(claimRow.Signature))
                             note = StringTable.LocalText487() + note;
