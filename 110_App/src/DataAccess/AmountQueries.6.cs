@@ -119,9 +119,9 @@ namespace DataAccess
                 newData.RegistryTable.AddRow(newItem);
                 SaveAndReturnId(newData, StringTable.BlankText(), (IDbTransaction)null);
                 entries.Clear();
-                // The reload uses Priority as the subtype, not the subtype argument. current may
-                // therefore be an entry other than the one the item was posted to.
-                DataSetLoader2.LinkEntriesByType(procedureId, check.Item.StatusCode, check.Item.Priority, check.Item.ContactId, entries, true, (IDbTransaction)null);
+                // The reload uses the subtype argument, so current is the entry the item was
+                // posted to.
+                DataSetLoader2.LinkEntriesByType(procedureId, check.Item.StatusCode, subtype, check.Item.ContactId, entries, true, (IDbTransaction)null);
                 Func<CreditorRegistryDataSet.CreditorRow, bool> notDeleted;
                 // The delegate is created once and cached in PredicateCache, so later calls reuse
                 // the same instance.
@@ -158,7 +158,7 @@ namespace DataAccess
                 }
                 // The message is appended only if it is not already present, so posting the same
                 // document twice does not duplicate the text.
-                if (!current.Signature.Contains(message))
+                if (Information.IsDBNull(current.Signature) || string.IsNullOrEmpty(current.Signature) || !current.Signature.Contains(message))
                 {
                     if (!Information.IsDBNull(current.Signature) && !string.IsNullOrEmpty(current.Signature))
                     {
@@ -249,7 +249,7 @@ namespace DataAccess
             IDbTransaction transaction = null;
             // Both numbers are computed before the transaction starts and outside it. They are
             // used only for an active claim, in the final update.
-            long previousNumber = NextSequenceWithType(procedureId, type, type, Guid.Empty, (IDbTransaction)null);
+            long previousNumber = NextSequenceWithType(procedureId, type, subtype, Guid.Empty, (IDbTransaction)null);
             long nextNumber = NextSequence(procedureId, Guid.Empty, type, (IDbTransaction)null);
             try
             {
@@ -356,9 +356,9 @@ namespace DataAccess
                     {
                         warning = StringTable.LinkedWarningFormat();
                     }
-                    // By operator precedence a matching amount aborts without asking. Only an
-                    // owned match prompts the user, and answering No rolls back.
-                    if (hasSameAmount || hasOwned && !MessageDisplay.ConfirmYesNo(owner, string.Concat(string.Format(warning, new object[] { filter.Item.CreditorCode, filter.Item.Fee2, type, queueText }), string.Format(StringTable.ConfirmSuffixFormat(), Interaction.IIf(isActive, StringTable.ConfirmActiveText(), StringTable.ConfirmInactiveText())))))
+                    // A matching amount or an owned match prompts the user, and answering No
+                    // rolls back.
+                    if ((hasSameAmount || hasOwned) && !MessageDisplay.ConfirmYesNo(owner, string.Concat(string.Format(warning, new object[] { filter.Item.CreditorCode, filter.Item.Fee2, type, queueText }), string.Format(StringTable.ConfirmSuffixFormat(), Interaction.IIf(isActive, StringTable.ConfirmActiveText(), StringTable.ConfirmInactiveText())))))
                     {
                         transaction.Rollback();
                         return;
