@@ -340,7 +340,7 @@ namespace DataAccess {
                     }
                     // Only Modified rows are sent. Added and deleted rows in changes are not
                     // written on this path.
-                    modified = (global::CreditorRegistry.CreditorRegistryDataSet)changes.GetChanges(DataRowState.Modified);
+                    modified = (global::CreditorRegistry.CreditorRegistryDataSet)changes.GetChanges(DataRowState.Modified) ?? new global::CreditorRegistry.CreditorRegistryDataSet();
                     adapter.DataAdapter.Update(modified);
                     global::CreditorRegistry.CreditorRegistryDataSet targetSet = (global::CreditorRegistry.CreditorRegistryDataSet)target.Table.DataSet;
                     DataSetLoader2.LoadDataSetInTransaction(source.CreditorId, targetSet, adapter.Transaction);
