@@ -86,15 +86,16 @@ public class AppSettings2
 		catch (Exception ex)
 		{
 			Exception ex2 = ex;
-			// If the failure happens before BeginTransaction, dbTransaction is null and Rollback
-			// throws.
-			dbTransaction.Rollback();
+			// If the failure happens before BeginTransaction, dbTransaction is null and no
+			// rollback is attempted.
+			dbTransaction?.Rollback();
 			throw new DataAccessException(StringTable.aeV(), ex2);
 		}
 		if (updated)
 		{
 			return;
 		}
+		dbTransaction = null;
 		try
 		{
 			ScalarQueryAdapter adapter2 = new ScalarQueryAdapter(ref DbConnectionManager.Connection);
@@ -108,7 +109,7 @@ public class AppSettings2
 		catch (Exception ex3)
 		{
 			Exception ex4 = ex3;
-			dbTransaction.Rollback();
+			dbTransaction?.Rollback();
 			throw new DataAccessException(StringTable.aeV(), ex4);
 		}
 	}
