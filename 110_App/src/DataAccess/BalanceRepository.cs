@@ -44,7 +44,7 @@ namespace DataAccess
 			}
 			catch (System.Exception ex)
 			{
-				adapter.Transaction.Rollback();
+				if (!object.ReferenceEquals(adapter, null) && !object.ReferenceEquals(adapter.Transaction, null)) adapter.Transaction.Rollback();
 				throw new global::DataSync.DataAccessException(App.Resources.StringTable.InsertErrorMessage(), ex);
 			}
 		}
@@ -59,13 +59,14 @@ namespace DataAccess
 				adapter.DataAdapter.UpdateCommand.Transaction = adapter.Transaction;
 				// Takes the Modified changes of the whole dataset, not only of the AssetCategory
 				// table. The return value is the number of rows the adapter reports as updated.
-				int count = adapter.DataAdapter.Update(data.GetChanges(System.Data.DataRowState.Modified));
+				System.Data.DataSet changes = data.GetChanges(System.Data.DataRowState.Modified);
+				int count = object.ReferenceEquals(changes, null) ? 0 : adapter.DataAdapter.Update(changes);
 				adapter.Transaction.Commit();
 				return count;
 			}
 			catch (System.Exception ex)
 			{
-				adapter.Transaction.Rollback();
+				if (!object.ReferenceEquals(adapter, null) && !object.ReferenceEquals(adapter.Transaction, null)) adapter.Transaction.Rollback();
 				throw new global::DataSync.DataAccessException(App.Resources.StringTable.UpdateErrorMessage(), ex);
 			}
 		}
@@ -78,7 +79,7 @@ namespace DataAccess
 				{
 					connection = global::App.Data4.DbConnectionManager.Connection;
 				}
-				global::App.Data.ItemQueryAdapter adapter = new global::App.Data.ItemQueryAdapter(ref global::App.Data4.DbConnectionManager.Connection);
+				global::App.Data.ItemQueryAdapter adapter = new global::App.Data.ItemQueryAdapter(ref connection);
 				CreditorRegistry.ItemGroup data = new CreditorRegistry.ItemGroup();
 				adapter.DataAdapter.SelectCommand = adapter.SecondaryCommand;
 				global::App.Data4.DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, App.Resources.StringTable.LocalText649(), global::App.Data4.RecordHelper.ToDbValue(id));
@@ -224,7 +225,7 @@ namespace DataAccess
 			}
 			catch (System.Exception ex)
 			{
-				adapter.Transaction.Rollback();
+				if (!object.ReferenceEquals(adapter, null) && !object.ReferenceEquals(adapter.Transaction, null)) adapter.Transaction.Rollback();
 				throw new global::DataSync.DataAccessException(App.Resources.StringTable.DeleteErrorMessage(), ex);
 			}
 		}
@@ -438,12 +439,13 @@ namespace DataAccess
 					filter = filter.Replace(App.Resources.StringTable.FilterPlaceholder(), App.Resources.StringTable.FilterReplacement());
 					filter = filter.Replace(App.Resources.StringTable.SecondFilterPlaceholder(), App.Resources.StringTable.SecondFilterReplacement());
 					filter += App.Resources.StringTable.FilterSuffix();
-					// Both insert positions are read from the command text as it was before either
-					// insert. So the ORDER BY insertion lands at the offset the marker had in the
-					// original text, not in the text after the filter was added. If either marker
+					// Each insert position is read from the command text as it stands at that
+					// insert, so the ORDER BY insertion lands at the marker's offset in the text
+					// after the filter was added. If either marker
 					// is missing, IndexOf returns -1 and Insert throws
 					// ArgumentOutOfRangeException, which is rethrown as DataAccessException.
-					adapter.DataAdapter.SelectCommand.CommandText = adapter.DataAdapter.SelectCommand.CommandText.Insert(adapter.DataAdapter.SelectCommand.CommandText.IndexOf(App.Resources.StringTable.OrderedInsertMarker()), App.Resources.StringTable.OrderedFilterPrefix() + filter).Insert(adapter.DataAdapter.SelectCommand.CommandText.IndexOf(App.Resources.StringTable.OrderByMarker()), App.Resources.StringTable.OrderByInsertText());
+					adapter.DataAdapter.SelectCommand.CommandText = adapter.DataAdapter.SelectCommand.CommandText.Insert(adapter.DataAdapter.SelectCommand.CommandText.IndexOf(App.Resources.StringTable.OrderedInsertMarker()), App.Resources.StringTable.OrderedFilterPrefix() + filter);
+					adapter.DataAdapter.SelectCommand.CommandText = adapter.DataAdapter.SelectCommand.CommandText.Insert(adapter.DataAdapter.SelectCommand.CommandText.IndexOf(App.Resources.StringTable.OrderByMarker()), App.Resources.StringTable.OrderByInsertText());
 				}
 				adapter.DataAdapter.Fill(data);
 				// Parameters are cleared after the fill so the command does not keep the caller's
