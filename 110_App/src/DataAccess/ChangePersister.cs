@@ -34,7 +34,7 @@ public class ChangePersister
 		catch (Exception ex)
 		{
 			ProjectData.SetProjectError(ex);
-			adapter.Transaction.Rollback();
+			adapter?.Transaction?.Rollback();
 			throw new DataAccessException(StringTable.ajW(), ex);
 		}
 	}
@@ -57,7 +57,7 @@ public class ChangePersister
 		catch (Exception ex)
 		{
 			ProjectData.SetProjectError(ex);
-			adapter.Transaction.Rollback();
+			adapter?.Transaction?.Rollback();
 			throw new DataAccessException(StringTable.ajW(), ex);
 		}
 	}
