@@ -805,27 +805,29 @@ namespace DataAccess
 				if (transaction != null)
 					adapter.SelectQueueByCreditorCommand.Transaction = transaction;
 				DbAdapterHelper.AddValueParameter(adapter.SelectQueueByCreditorCommand, StringTable.ContactIdParameter(), contactId);
-				IDataReader reader = adapter.SelectQueueByCreditorCommand.ExecuteReader();
-				var labels = new List<KeyValuePair<SortOrder, string>>();
-
-				while (reader.Read())
+				using (IDataReader reader = adapter.SelectQueueByCreditorCommand.ExecuteReader())
 				{
-					int status = Convert.ToInt32(reader[StringTable.CachedString708()]);
-					object typeValue = reader[StringTable.CachedString742()];
-					Guid typeId = typeValue == null ? Guid.Empty : (Guid)typeValue;
-					string typeName = RecordHelper.GetAssetKindName(RecordHelper.FindAssetType(typeId, null));
-					object name = reader[StringTable.NameColumn()];
-					string text = Conversions.ToString(Operators.AddObject(Operators.AddObject(name, StringTable.LocalText487()), typeName));
+					var labels = new List<KeyValuePair<SortOrder, string>>();
 
-					if (status >= 11 && status <= 15)
-						labels.Add(new KeyValuePair<SortOrder, string>(SortOrder.Descending, text));
-					else if (status == 100)
-						labels.Add(new KeyValuePair<SortOrder, string>(SortOrder.Ascending, text));
-					else
-						labels.Add(new KeyValuePair<SortOrder, string>(SortOrder.Random, text));
+					while (reader.Read())
+					{
+						int status = Convert.ToInt32(reader[StringTable.CachedString708()]);
+						object typeValue = reader[StringTable.CachedString742()];
+						Guid typeId = typeValue == null || Information.IsDBNull(typeValue) ? Guid.Empty : (Guid)typeValue;
+						string typeName = RecordHelper.GetAssetKindName(RecordHelper.FindAssetType(typeId, null));
+						object name = reader[StringTable.NameColumn()];
+						string text = Conversions.ToString(Operators.AddObject(Operators.AddObject(name, StringTable.LocalText487()), typeName));
+
+						if (status >= 11 && status <= 15)
+							labels.Add(new KeyValuePair<SortOrder, string>(SortOrder.Descending, text));
+						else if (status == 100)
+							labels.Add(new KeyValuePair<SortOrder, string>(SortOrder.Ascending, text));
+						else
+							labels.Add(new KeyValuePair<SortOrder, string>(SortOrder.Random, text));
+					}
+
+					return labels;
 				}
-
-				return labels;
 			}
 			catch (Exception ex)
 			{
@@ -1682,7 +1684,7 @@ namespace DataAccess
 
 		private static string FormatLinkedClaim(CreditorRegistryDataSet dataSet, Guid contactId, Guid agentId, string text, CreditorRow entry)
 		{
-			if (dataSet.Claims.Where(claim => claim.Identifier == agentId).ToList().Count > 0 && contactId != entry.ContactId)
+			if (dataSet.Claims.Where(claim => claim.Identifier == agentId && claim.ContactId != contactId).ToList().Count > 0)
 			{
 				if (entry.Queue == 100)
 					return string.Format(StringTable.LinkedClaimFormat(), entry.Number, ExtractSecondGroup(text));
