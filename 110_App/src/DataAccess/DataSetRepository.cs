@@ -113,9 +113,9 @@ public class DataSetRepository
 		catch (Exception ex)
 		{
 			Exception ex2 = ex;
-			// If the adapter constructor throws, adapter is still null and this line throws a
-			// NullReferenceException that replaces the original error.
-			adapter.Transaction.Rollback();
+			// If the adapter constructor throws, adapter is still null and no rollback is
+			// attempted.
+			adapter?.Transaction?.Rollback();
 			throw new DataAccessException(StringTable.aeL(), ex2);
 		}
 	}
@@ -135,7 +135,7 @@ public class DataSetRepository
 		catch (Exception ex)
 		{
 			Exception ex2 = ex;
-			adapter.Transaction.Rollback();
+			adapter?.Transaction?.Rollback();
 			throw new DataAccessException(StringTable.ael(), ex2);
 		}
 	}
@@ -157,7 +157,7 @@ public class DataSetRepository
 		catch (Exception ex)
 		{
 			Exception ex2 = ex;
-			adapter.Transaction.Rollback();
+			adapter?.Transaction?.Rollback();
 			throw new DataAccessException(StringTable.aeM(), ex2);
 		}
 	}
