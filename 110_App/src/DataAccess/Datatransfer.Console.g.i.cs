@@ -601,7 +601,7 @@ namespace DataAccess {
                     System.DateTime yearStart = periodStart;
                     int days;
                     if (System.DateTime.Compare(yearStart, new System.DateTime(2015, 6, 1)) < 0) {
-                        days = CountDaysInPeriod(yearStart, new System.DateTime(2015, 5, 31));
+                        days = CountDaysInPeriod(yearStart, System.DateTime.Compare(periodEnd, new System.DateTime(2015, 5, 31)) < 0 ? periodEnd : new System.DateTime(2015, 5, 31));
                         interest += principal * days * System.Convert.ToDouble(rate) / 360.0;
                         yearStart = new System.DateTime(2015, 6, 1);
                     }
@@ -614,7 +614,7 @@ namespace DataAccess {
                         yearStart = new System.DateTime(nextYear, 1, 1);
                         yearEnd = new System.DateTime(nextYear, 12, 31);
                     }
-                    days = CountDaysInPeriod(yearStart, periodEnd);
+                    days = System.DateTime.Compare(yearStart, periodEnd) <= 0 ? CountDaysInPeriod(yearStart, periodEnd) : 0;
                     if (days > 0) {
                         interest += principal * days * System.Convert.ToDouble(rate) / DaysInYear(yearStart.Year);
                     }
