@@ -107,6 +107,7 @@ namespace DataAccess
                 {
                     InfoLog.InfoFormat(StringTable.aIP(), employeeInfo.Code);
                     ((AdapterBase)qProv).DeleteCommand.Transaction = qProv.Transaction;
+                    ((AdapterBase)qProv).DeleteCommand.Parameters.Clear();
                     DbAdapterHelper.AddValueParameter(((AdapterBase)qProv).DeleteCommand, StringTable.vf(), RecordHelper.ToDbValue(employeeInfo.Key));
                     ((AdapterBase)qProv).DeleteCommand.ExecuteNonQuery();
                 }
