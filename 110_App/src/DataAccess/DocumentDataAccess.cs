@@ -48,9 +48,10 @@ namespace DataAccess
             catch (Exception ex)
             {
                 Exception err = ex;
-                // If the adapter constructor throws, customPSPhotoTable is still null and this
-                // line throws NullReferenceException, hiding the original exception.
-                customPSPhotoTable.Transaction.Rollback();
+                // If the adapter constructor or BeginTransaction throws, there is no transaction
+                // to roll back.
+                if (customPSPhotoTable != null && customPSPhotoTable.Transaction != null)
+                    customPSPhotoTable.Transaction.Rollback();
                 throw new DataAccessException(StringTable.SaveDataError(), err);
             }
         }
@@ -78,7 +79,8 @@ namespace DataAccess
             catch (Exception ex)
             {
                 Exception err = ex;
-                customPSPhotoTable.Transaction.Rollback();
+                if (customPSPhotoTable != null && customPSPhotoTable.Transaction != null)
+                    customPSPhotoTable.Transaction.Rollback();
                 throw new DataAccessException(StringTable.UpdateDataError(), err);
             }
         }
@@ -130,7 +132,8 @@ namespace DataAccess
             catch (Exception ex)
             {
                 Exception err = ex;
-                customPSPhotoTable.Transaction.Rollback();
+                if (customPSPhotoTable != null && customPSPhotoTable.Transaction != null)
+                    customPSPhotoTable.Transaction.Rollback();
                 throw new DataAccessException(StringTable.DeleteDataError(), err);
             }
         }
