@@ -486,7 +486,7 @@ namespace DataAccess
             // uppercased; an empty or whitespace Column02 throws IndexOutOfRangeException.
             string name = pRow.Column03;
             name = name + StringTable.NameSeparator() + pRow.Column02.Trim().ToUpper()[0].ToString();
-            if (!pRow.IsColumn04Null())
+            if (!pRow.IsColumn04Null() && !string.IsNullOrWhiteSpace(pRow.Column04))
             {
                 name += pRow.Column04.Trim().ToUpper()[0].ToString();
             }
@@ -497,7 +497,7 @@ namespace DataAccess
             {
                 // On a clash the full Column02 is used with the first character of Column04; this
                 // longer name is not checked again for uniqueness.
-                name = CommonHelpers.SanitizeFileName(StringTable.FolderNamePrefix() + pRow.Column03 + StringTable.NameSeparator() + pRow.Column02 + StringTable.NameSeparator() + (pRow.IsColumn04Null() ? string.Empty : pRow.Column04.Substring(0, 1)));
+                name = CommonHelpers.SanitizeFileName(StringTable.FolderNamePrefix() + pRow.Column03 + StringTable.NameSeparator() + pRow.Column02 + StringTable.NameSeparator() + (pRow.IsColumn04Null() || string.IsNullOrWhiteSpace(pRow.Column04) ? string.Empty : pRow.Column04.Substring(0, 1)));
             }
             return name;
         }
