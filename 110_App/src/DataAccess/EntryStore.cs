@@ -205,7 +205,10 @@ namespace DataAccess
                 session.Transaction = session.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
                 session.DataAdapter.UpdateCommand.Transaction = session.Transaction;
                 var changes = entries.GetChanges(DataRowState.Modified);
-                session.DataAdapter.Update(changes);
+                if (changes != null)
+                {
+                    session.DataAdapter.Update(changes);
+                }
                 session.Transaction.Commit();
             }
             catch (Exception ex)
