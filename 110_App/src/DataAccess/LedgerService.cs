@@ -570,8 +570,8 @@ namespace DataAccess
             titleElement.InnerText = Interaction.IIf(flag, StringTable.aCO() + r.d + StringTable.aCo(), r.d).ToString();
             itemElement.AppendChild(titleElement);
             titleElement = xmlDocument.CreateElement(StringTable.aCP());
-            // When I() is true, b was null, and every amount field shows placeholder text instead
-            // of a number. I() is tested even for the c and C columns.
+            // When I(), K() or J() is true, b, c or C was null, and that amount field shows
+            // placeholder text instead of a number.
             if (r.I())
             {
                 titleElement.InnerText = Interaction.IIf(flag, StringTable.aCp(), StringTable.LocalText511()).ToString();
@@ -582,7 +582,7 @@ namespace DataAccess
             }
             itemElement.AppendChild(titleElement);
             titleElement = xmlDocument.CreateElement(StringTable.aCQ());
-            if (r.I())
+            if (r.K())
             {
                 titleElement.InnerText = Interaction.IIf(flag, StringTable.aCp(), StringTable.LocalText511()).ToString();
             }
@@ -592,7 +592,7 @@ namespace DataAccess
             }
             itemElement.AppendChild(titleElement);
             titleElement = xmlDocument.CreateElement(StringTable.aCq());
-            if (r.I())
+            if (r.J())
             {
                 titleElement.InnerText = Interaction.IIf(flag, StringTable.aCp(), StringTable.LocalText511()).ToString();
             }
