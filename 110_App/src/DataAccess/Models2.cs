@@ -66,7 +66,10 @@ namespace DataAccess
             }
             catch (Exception ex)
             {
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                {
+                    adapter.Transaction.Rollback();
+                }
                 throw new DataAccessException(StringTable.adp(), ex);
             }
             // The returned Guid is always Guid.Empty; no caller can get a new key from it.
@@ -92,7 +95,10 @@ namespace DataAccess
             }
             catch (Exception ex)
             {
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                {
+                    adapter.Transaction.Rollback();
+                }
                 throw new DataAccessException(StringTable.adQ(), ex);
             }
             // Always returns Guid.Empty.
@@ -116,7 +122,10 @@ namespace DataAccess
             }
             catch (Exception ex)
             {
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                {
+                    adapter.Transaction.Rollback();
+                }
                 throw new DataAccessException(StringTable.adr(), ex);
             }
         }
@@ -150,7 +159,10 @@ namespace DataAccess
             }
             catch (Exception ex)
             {
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                {
+                    adapter.Transaction.Rollback();
+                }
                 throw new DataAccessException(StringTable.ads(), ex);
             }
         }
@@ -169,7 +181,10 @@ namespace DataAccess
             }
             catch (Exception ex)
             {
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                {
+                    adapter.Transaction.Rollback();
+                }
                 throw new DataAccessException(StringTable.adT(), ex);
             }
         }
