@@ -145,7 +145,7 @@ namespace DataAccess
 						{
 							object kindValue = dataReader[StringTable.CachedString742()];
 							global::System.Guid kindId;
-							if (kindValue == null)
+							if (kindValue == null || global::System.Convert.IsDBNull(kindValue))
 							{
 								kindId = default(global::System.Guid);
 							}
