@@ -226,7 +226,10 @@ namespace DataAccess
             }
             catch (Exception exception)
             {
-                currentTransaction.Rollback();
+                if (transaction == null)
+                {
+                    currentTransaction.Rollback();
+                }
                 throw new DataAccessException(StringTable.FillLockedHistoryError(), exception);
             }
         }
@@ -1212,7 +1215,10 @@ namespace DataAccess
             }
             catch (Exception exception)
             {
-                store.Transaction.Rollback();
+                if (transaction == null)
+                {
+                    store.Transaction.Rollback();
+                }
                 throw new DataAccessException(StringTable.ClearOutcomeError(), exception);
             }
         }
@@ -1245,7 +1251,10 @@ namespace DataAccess
             }
             catch (Exception exception)
             {
-                store.Transaction.Rollback();
+                if (transaction == null)
+                {
+                    store.Transaction.Rollback();
+                }
                 throw new DataAccessException(StringTable.RemoveRecordError(), exception);
             }
         }
@@ -1554,7 +1563,10 @@ namespace DataAccess
             }
             catch (Exception exception)
             {
-                store.Transaction.Rollback();
+                if (transaction == null)
+                {
+                    store.Transaction.Rollback();
+                }
                 throw new DataAccessException(StringTable.DeleteOutcomeError(), exception);
             }
         }
