@@ -154,11 +154,11 @@ public class RecordLoader
 	}
 
 	/// <summary>
-	/// Search text is formatted straight into the filter expression, so quotes in it change or
-	/// break the expression.
+	/// Search text has its quotes doubled before it is formatted into the filter expression.
 	/// </summary>
 	public static ItemDataSet2 LoadMatching(string searchText, bool flag = true)
 	{
+		searchText = EscapeFilterText(searchText);
 		ItemDataSet2 allRows = LoadFiltered(true);
 		ItemDataSet2 result = new ItemDataSet2();
 		if (DbConnectionManager.GetConnectionKind(DbConnectionManager.Connection) == DbConnectionManager.ConnectionKind.Npgsql)
@@ -566,6 +566,7 @@ public class RecordLoader
 	/// </summary>
 	public static ItemDataSet2 LoadExcluding(Guid id, bool includeFirst = false, bool includeSecond = false, bool includeExcluded = false, string searchText = null)
 	{
+		searchText = EscapeFilterText(searchText);
 		ItemDataSet2 allRows = LoadFiltered(true);
 		ItemDataSet2 result = new ItemDataSet2();
 		string filter = string.Format(StringTable.ajq(), id.ToString());
@@ -603,6 +604,7 @@ public class RecordLoader
 
 	public static ItemDataSet2 LoadByFlags(bool firstFlag, bool secondFlag, string searchText = null)
 	{
+		searchText = EscapeFilterText(searchText);
 		ItemDataSet2 allRows = LoadFiltered(true);
 		ItemDataSet2 result = new ItemDataSet2();
 		string filter;
@@ -631,6 +633,7 @@ public class RecordLoader
 
 	public static ItemDataSet2 LoadByStatus(bool status, string searchText = null)
 	{
+		searchText = EscapeFilterText(searchText);
 		ItemDataSet2 allRows = LoadFiltered(true);
 		ItemDataSet2 result = new ItemDataSet2();
 		string filter;
@@ -698,5 +701,14 @@ public class RecordLoader
 			}
 		}
 		return false;
+	}
+
+	private static string EscapeFilterText(string text)
+	{
+		if (text == null)
+		{
+			return null;
+		}
+		return text.Replace("'", "''");
 	}
 }
