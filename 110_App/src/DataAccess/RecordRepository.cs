@@ -50,7 +50,7 @@ namespace DataAccess
 			{
 				ProjectData.SetProjectError(ex2);
 				Exception exc = ex2;
-				adapter.Transaction.Rollback();
+				adapter?.Transaction?.Rollback();
 				throw new DataAccessException(StringTable.abW(), exc);
 			}
 		}
@@ -88,7 +88,7 @@ namespace DataAccess
 			{
 				ProjectData.SetProjectError(ex2);
 				Exception exc = ex2;
-				adapter.Transaction.Rollback();
+				adapter?.Transaction?.Rollback();
 				throw new DataAccessException(StringTable.abw(), exc);
 			}
 		}
@@ -110,7 +110,7 @@ namespace DataAccess
 			{
 				ProjectData.SetProjectError(ex2);
 				Exception exc = ex2;
-				adapter.Transaction.Rollback();
+				adapter?.Transaction?.Rollback();
 				throw new DataAccessException(StringTable.abx(), exc);
 			}
 		}
