@@ -40,8 +40,8 @@ namespace DataAccess
 
         /// <summary>
         /// Inserts only the rows of ItemList that are in the Added state, after filling in derived
-        /// fields and the sort code. The commit always runs here, even when a transaction was
-        /// passed in by the caller, unlike SetLinkedIds and SaveChanges.
+        /// fields and the sort code. As in SetLinkedIds and SaveChanges, a transaction passed in
+        /// by the caller is left for the caller to commit.
         /// </summary>
         public static void InsertRecords(DebtAccount account, IDbTransaction transaction = null)
         {
@@ -70,7 +70,10 @@ namespace DataAccess
                     ApplyDebtorSortCode(added, commands.Transaction);
                     DbAdapterHelper.UpdateTable(commands.DataAdapter, added);
                 }
-                commands.Transaction.Commit();
+                if (transaction == null)
+                {
+                    commands.Transaction.Commit();
+                }
             }
             catch (Exception ex)
             {
@@ -84,7 +87,7 @@ namespace DataAccess
 
         /// <summary>
         /// Sends only the Modified rows of the whole dataset through the adapter's update command.
-        /// As with InsertRecords, it commits even a transaction supplied by the caller.
+        /// As with InsertRecords, a transaction supplied by the caller is not committed here.
         /// </summary>
         public static void UpdateRecords(DebtAccount account, IDbTransaction transaction = null)
         {
@@ -101,8 +104,15 @@ namespace DataAccess
                     commands.Transaction = commands.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
                 }
                 commands.DataAdapter.UpdateCommand.Transaction = commands.Transaction;
-                commands.DataAdapter.Update(account.GetChanges(DataRowState.Modified));
-                commands.Transaction.Commit();
+                DataSet modified = account.GetChanges(DataRowState.Modified);
+                if (modified != null)
+                {
+                    commands.DataAdapter.Update(modified);
+                }
+                if (transaction == null)
+                {
+                    commands.Transaction.Commit();
+                }
             }
             catch (Exception ex)
             {
@@ -947,21 +957,19 @@ namespace DataAccess
                 }
                 else
                 {
-                    // The search starts from the first history row, even when that row's date
-                    // falls on or after the procedure date. The check after the loop then returns
-                    // 0 in that case, even if earlier entries exist.
-                    PriceHistory.PriceEntry latest = (PriceHistory.PriceEntry)history.Entries.Rows[0];
+                    // The search considers only rows dated before the procedure date. When there
+                    // is none, the check after the loop returns 0.
+                    PriceHistory.PriceEntry latest = null;
                     foreach (PriceHistory.PriceEntry entry in history.Entries)
                     {
-                        if (DateTime.Compare(entry.Date, procedure.DateValue1) < 0 && DateTime.Compare(entry.Date, latest.Date) > 0)
+                        if (DateTime.Compare(entry.Date, procedure.DateValue1) < 0 && (latest == null || DateTime.Compare(entry.Date, latest.Date) > 0))
                         {
                             latest = entry;
                         }
                     }
                     // Example: with a procedure date of March 1 and entries dated Feb 10 and Feb
-                    // 20, Feb 20 wins. If the seed row is dated March 5 and no later-dated row
-                    // precedes March 1, the result is 0.
-                    if (DateTime.Compare(latest.Date, procedure.DateValue1) >= 0)
+                    // 20, Feb 20 wins. If no entry precedes March 1, the result is 0.
+                    if (latest == null || DateTime.Compare(latest.Date, procedure.DateValue1) >= 0)
                     {
                         result = 0d;
                     }
