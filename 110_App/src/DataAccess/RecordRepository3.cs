@@ -86,7 +86,7 @@ namespace DataAccess
                 {
                     command.CommandText = query;
                     DbAdapterHelper.AddValueParameter(command, StringTable.wK(), id);
-                    IDataReader reader = command.ExecuteReader();
+                    using IDataReader reader = command.ExecuteReader();
                     List<string> list = new List<string>();
                     while (reader.Read())
                     {
@@ -683,7 +683,7 @@ namespace DataAccess
             catch (Exception ex)
             {
                 DataAccessException error = new DataAccessException(StringTable.alL(), ex);
-                if (transaction != null && transaction.Connection != null)
+                if (transaction == null && adapter != null && adapter.Transaction != null)
                 {
                     adapter.Transaction.Rollback();
                 }
@@ -877,10 +877,9 @@ namespace DataAccess
             {
                 MailRegistryAdapter adapter = new MailRegistryAdapter(ref DbConnectionManager.Connection);
                 DbAdapterHelper.AddValueParameter(adapter.SelectMailByIdCommand, StringTable.LocalText649(), RecordHelper.ToDbValue(procedureId));
-                object value;
+                object value = adapter.SelectMailByIdCommand.ExecuteScalar();
                 try
                 {
-                    value = adapter.SelectMailByIdCommand.ExecuteScalar();
                     if (Information.IsDBNull(value))
                     {
                         result = 1L;
