@@ -227,7 +227,7 @@ namespace DataAccess
             }
             catch (Exception ex)
             {
-                adapter.Transaction.Rollback();
+                adapter?.Transaction?.Rollback();
 
                 throw new DataSync.DataAccessException(App.Resources.StringTable.aBY(), ex);
             }
@@ -253,7 +253,7 @@ namespace DataAccess
             }
             catch (Exception ex)
             {
-                adapter.Transaction.Rollback();
+                adapter?.Transaction?.Rollback();
 
                 throw new DataSync.DataAccessException(App.Resources.StringTable.aBy(), ex);
             }
