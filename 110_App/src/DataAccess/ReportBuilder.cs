@@ -360,7 +360,7 @@ public class ReportBuilder
         {
             ProjectData.SetProjectError(ex);
             var error = ex;
-            adapter.Transaction.Rollback();
+            adapter?.Transaction?.Rollback();
             throw new DataAccessException(StringTable.InsertError(), error);
         }
     }
@@ -396,7 +396,7 @@ public class ReportBuilder
         {
             ProjectData.SetProjectError(ex);
             var error = ex;
-            adapter.Transaction.Rollback();
+            adapter?.Transaction?.Rollback();
             throw new DataAccessException(StringTable.UpdateError(), error);
         }
     }
@@ -421,7 +421,7 @@ public class ReportBuilder
         {
             ProjectData.SetProjectError(ex);
             var error = ex;
-            adapter.Transaction.Rollback();
+            adapter?.Transaction?.Rollback();
             throw new DataAccessException(StringTable.DeleteError(), error);
         }
     }
